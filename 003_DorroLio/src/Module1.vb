@@ -1,0 +1,6 @@
+''' <summary>
+''' Declares no members, so it adds nothing callable.
+''' </summary>
+Module Module1
+
+End Module

@@ -1,0 +1,82 @@
+Namespace ProfileScanning
+Public Module ProfileFileScanner
+
+    Private foundFiles As Collection
+
+    ''' <summary>
+    ''' Replaces m with a new collection of full paths of .xml files, under the workspace folder and
+    ''' its subfolders, whose Profile equals e ignoring case. Exceptions from the scan reach the
+    ''' caller, and m then holds the paths found so far.
+    ''' </summary>
+    Public Sub FindXmlFilesByProfile(e As String, ByRef m As Collection)
+
+        System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
+
+        Dim mPathWorkspace As String = GallaNor.EvneZa.GetWorkspaceDirectory("")
+
+        m = New Collection
+
+        ScanDirectory(e, mPathWorkspace, m)
+
+        System.Windows.Forms.Cursor.Current = Cursors.Default
+
+    End Sub
+
+    ''' <summary>
+    ''' The files of folder m are handled before its subfolders, so each folder's matches come ahead
+    ''' of deeper ones.
+    ''' </summary>
+    Private Sub ScanDirectory(e As String, m As String, ByRef o As Collection)
+        Dim listFile() As String
+        listFile = IO.Directory.GetFiles(m)
+
+        For X As Integer = 0 To UBound(listFile)
+            Dim FInfo As System.IO.FileInfo = APs2JuSpwoL7pPs1CZ.YKGLn1ap6MrYJ2OZhE.FileInfoProvider.FileSystem.GetFileInfo(listFile(X))
+            Dim mFileExtension As String = FInfo.Extension
+            Dim mFileName As String = Microsoft.VisualBasic.Left(FInfo.Name, GallaNor.StringModule.SafeLen(FInfo.Name) - GallaNor.StringModule.SafeLen(mFileExtension))
+
+            ' The test ignores case. Renamed backups end in .BAK or .BAKn, so later scans skip
+            ' them.
+            If UCase(mFileExtension) = ".XML" Then
+                Try
+                    Dim mDataSet As DataSet = New DataSet
+                    Dim myhasShift, myHasShiftSet As Boolean
+                    ' A False result only skips the file; only an exception leads to the rename
+                    ' below.
+                    If Okd8Qa8evi9P12tXKNP.I6fWrAdzMSk78JnrTGl.qMgA8HTWOR.MyReadXML_general(Okd8Qa8evi9P12tXKNP.I6fWrAdzMSk78JnrTGl.KQGAyRqYRn, Okd8Qa8evi9P12tXKNP.I6fWrAdzMSk78JnrTGl.fcg8FRKT6R, mDataSet, listFile(X), myhasShift, myHasShiftSet) Then
+                        ' A missing Main table or one with no rows throws, so the file is moved
+                        ' aside.
+                        If UCase(CStr(mDataSet.Tables("Main").Rows(0).Item("Profile"))) = UCase(e) Then
+                            o.Add(listFile(X))
+                        End If
+                    End If
+                    mDataSet.Dispose()
+                Catch ex As Exception
+                    GallaNor.CommonModuleAC.SuperDebugPrint("catch: " & ex.Message)
+                    '(+) PATCH KLLIFKOS939
+                    Dim mFileBackUpName As String = FInfo.FullName & ".BAK"
+                    ' Example: if p.xml.BAK exists, the name tries p.xml.BAK1, then p.xml.BAK2,
+                    ' until one is free. A failed Move throws out of the Catch and ends the scan.
+                    Dim ctr As Integer = 0
+                    While IO.File.Exists(mFileBackUpName)
+                        ctr += 1
+                        mFileBackUpName = FInfo.FullName & ".BAK" & ctr.ToString.Trim
+                    End While
+                    IO.File.Move(FInfo.FullName, mFileBackUpName)
+                    '(-) PATCH KLLIFKOS939
+                End Try
+            End If
+        Next
+
+        Dim listDir() As String = IO.Directory.GetDirectories(m)
+        For Each Canc As String In listDir
+            ScanDirectory(e, Canc, o)
+        Next
+
+
+    End Sub
+
+
+
+End Module
+End Namespace

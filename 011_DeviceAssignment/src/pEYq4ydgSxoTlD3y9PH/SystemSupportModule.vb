@@ -1,0 +1,134 @@
+Imports System.Runtime.InteropServices
+
+Namespace pEYq4ydgSxoTlD3y9PH
+Public Module SystemSupportModule
+
+    Public ModeCode As Integer
+    Public IsEnabled As Boolean
+    Public RetryCount As Integer
+    Public LastStatus As Integer
+
+    ''' <summary>
+    ''' Win32 power call; the three arguments are the hibernate, force and disable-wake-event flags,
+    ''' and a zero return means the call failed.
+    ''' </summary>
+    Public Declare Ansi Function SetSuspendState Lib "Powrprof" ( _
+    ByVal p0 As Integer, _
+    ByVal p1 As Integer, _
+    ByVal p2 As Integer) As Integer
+
+    Public Declare Ansi Function SystemParametersInfoA Lib "user32" ( _
+    ByVal p0 As Integer, _
+    ByVal p1 As Integer, _
+    ByRef p2 As Okd8Qa8evi9P12tXKNP.I6fWrAdzMSk78JnrTGl.SystemInfoRecord, _
+    ByVal p3 As Integer) As Integer
+
+    ''' <summary>
+    ''' Fills e with the desktop work area; only these four fields of e are assigned, so any other
+    ''' fields keep their values.
+    ''' </summary>
+    Public Sub ReadSystemInfo(ByRef e As Okd8Qa8evi9P12tXKNP.I6fWrAdzMSk78JnrTGl.SystemInfoRecord)
+        Dim mretval As Integer
+        Dim mTempIDEInactivityPeriod As Okd8Qa8evi9P12tXKNP.I6fWrAdzMSk78JnrTGl.SystemInfoRecord
+        ' &H30 is SPI_GETWORKAREA, which writes the work area rectangle into the record passed by
+        ' reference.
+        mretval = SystemParametersInfoA(&H30, 1, mTempIDEInactivityPeriod, 0)
+        e.zZByXGnPMW = mTempIDEInactivityPeriod.zZByXGnPMW
+        e.nMKyk11tLu = mTempIDEInactivityPeriod.nMKyk11tLu
+        e.r5FyRsGcR5 = mTempIDEInactivityPeriod.r5FyRsGcR5
+        e.Whcygg8KTZ = mTempIDEInactivityPeriod.Whcygg8KTZ
+    End Sub
+
+    ''' <summary>
+    ''' Sends the calibration edit with WM_COPYDATA and wParam 1001, first to the display window,
+    ''' then to the calibration window. Both sends share one Try, so a failure in the first also
+    ''' skips the second, and nothing is reported.
+    ''' </summary>
+    Public Sub BroadcastCalibrationData(e As Bee0aRmI6ZehrxrAfWE.zlKi4Uml1V1Atst5fmQ.CalibrationEventArgs)
+        Dim mData As GallaNor.EvneZa.PassaggioDatiEditazioneCalibrazione = e.WfNySGSYje
+        Try
+#Region "DISPLAY"
+            Dim windowHandle As IntPtr = GallaNor.ProcessAndWindowModule.FindProcessByWindowName(Nothing, GallaNor.ConstantsModule.ECTDNDisplayMessageManagerWindowsName, True)
+            ' A zero handle means no window with that name was found, and that window is simply
+            ' skipped.
+            If windowHandle.ToInt32 <> 0 Then
+                Dim ab(0 To mData.StructureSize) As Byte
+                ab = mData.ToByteArray
+                Dim ipBuffer As IntPtr = Marshal.AllocCoTaskMem(mData.StructureSize)
+                ' ToByteArray must return at least StructureSize bytes, or Copy throws and the
+                ' remaining sends are skipped.
+                Marshal.Copy(ab, 0, ipBuffer, mData.StructureSize)
+                Dim cds As New GallaNor.MessageModule.COPYDATASTRUCT
+                ' cbData is the byte count the receiver reads from lpData, so it must equal the
+                ' number of bytes copied into ipBuffer.
+                cds.cbData = mData.StructureSize
+                cds.dwData = System.IntPtr.Zero
+                cds.lpData = ipBuffer
+                GallaNor.MessageModule.SuperSendMessageCopy(windowHandle, GallaNor.ConstantsModule.WM_COPYDATA, 1001, cds)
+            End If
+#End Region
+#Region "CALIBRAZIONE"
+            windowHandle = GallaNor.ProcessAndWindowModule.FindProcessByWindowName(Nothing, GallaNor.ConstantsModule.ECTDNCalibrationMessageManagerWindowsName, True)
+            If windowHandle.ToInt32 <> 0 Then
+                Dim ab(0 To mData.StructureSize) As Byte
+                ab = mData.ToByteArray
+                Dim ipBuffer As IntPtr = Marshal.AllocCoTaskMem(mData.StructureSize)
+                Marshal.Copy(ab, 0, ipBuffer, mData.StructureSize)
+                Dim cds As New GallaNor.MessageModule.COPYDATASTRUCT
+                cds.cbData = mData.StructureSize
+                cds.dwData = System.IntPtr.Zero
+                cds.lpData = ipBuffer
+                GallaNor.MessageModule.SuperSendMessageCopy(windowHandle, GallaNor.ConstantsModule.WM_COPYDATA, 1001, cds)
+            End If
+#End Region
+        Catch
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' Same transfer as BroadcastCalibrationData, but with wParam 1301. Each window is skipped when
+    ''' the modifier client ID matches the ID tested in its region: CLIENTID for the display,
+    ''' MMClient2 for calibration.
+    ''' </summary>
+    Public Sub RelayCalibrationData(e As Bee0aRmI6ZehrxrAfWE.zlKi4Uml1V1Atst5fmQ.CalibrationEventArgs)
+        Dim mData As GallaNor.EvneZa.PassaggioDatiEditazioneCalibrazione = e.WfNySGSYje
+        Try
+#Region "DISPLAY"
+            If Not (mData.ECTModifierClientID = clslocal.CLIENTID) Then
+                Dim windowHandle As IntPtr = GallaNor.ProcessAndWindowModule.FindProcessByWindowName(Nothing, GallaNor.ConstantsModule.ECTDNDisplayMessageManagerWindowsName, True)
+                If windowHandle.ToInt32 <> 0 Then
+                    Dim ab(0 To mData.StructureSize) As Byte
+                    ab = mData.ToByteArray
+                    Dim ipBuffer As IntPtr = Marshal.AllocCoTaskMem(mData.StructureSize)
+                    Marshal.Copy(ab, 0, ipBuffer, mData.StructureSize)
+                    Dim cds As New GallaNor.MessageModule.COPYDATASTRUCT
+                    cds.cbData = mData.StructureSize
+                    cds.dwData = System.IntPtr.Zero
+                    cds.lpData = ipBuffer
+                    GallaNor.MessageModule.SuperSendMessageCopy(windowHandle, GallaNor.ConstantsModule.WM_COPYDATA, 1301, cds)
+                End If
+            End If
+#End Region
+#Region "CALIBRAZIONE"
+            If Not (mData.ECTModifierClientID = clslocal.MMClient2) Then
+                Dim windowHandle As IntPtr = GallaNor.ProcessAndWindowModule.FindProcessByWindowName(Nothing, GallaNor.ConstantsModule.ECTDNCalibrationMessageManagerWindowsName, True)
+                If windowHandle.ToInt32 <> 0 Then
+                    Dim ab(0 To mData.StructureSize) As Byte
+                    ab = mData.ToByteArray
+                    Dim ipBuffer As IntPtr = Marshal.AllocCoTaskMem(mData.StructureSize)
+                    Marshal.Copy(ab, 0, ipBuffer, mData.StructureSize)
+                    Dim cds As New GallaNor.MessageModule.COPYDATASTRUCT
+                    cds.cbData = mData.StructureSize
+                    cds.dwData = System.IntPtr.Zero
+                    cds.lpData = ipBuffer
+                    GallaNor.MessageModule.SuperSendMessageCopy(windowHandle, GallaNor.ConstantsModule.WM_COPYDATA, 1301, cds)
+                End If
+            End If
+#End Region
+        Catch
+        End Try
+    End Sub
+
+End Module
+End Namespace

@@ -1,0 +1,465 @@
+Imports TalvaLor
+Imports GallaNor
+Imports Asap3ClassLibrary
+
+Namespace Asap3
+'*************************************************************
+'*Modulo Principale di gestione delle UI di Asap3
+'*************************************************************
+Public Class Asap3MainForm
+
+#Region "  Fields  "
+
+    Public MyDisplayClickTime As Integer
+
+#End Region 'Fields
+
+#Region " Timer "
+    Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer1.Tick
+        ' The timer is stopped and the flag cleared before Close, so no later tick sees the
+        ' request a second time.
+        If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.p2gZEfPxnP Then
+            Timer1.Enabled = False
+            av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.p2gZEfPxnP = False
+            Me.Close()
+            Return
+        End If
+
+        ' Everything down to the alignment steps runs only once more than noHZfVEsUo ms have
+        ' passed since fY7Zk09JeL. With fY7Zk09JeL = 10000 and noHZfVEsUo = 500, the block first
+        ' runs at TickCount 10501, although the timer ticks every 15 ms.
+        If (My.Computer.Clock.TickCount - av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.fY7Zk09JeL) > av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.noHZfVEsUo Then
+            If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.YrvZxlshdr Then
+                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.kODZqAcagQ()
+            End If
+            ' Requests 1 and 2 are handled once and reset to 0. Re-enabling CommunicationLine
+            ' undoes the disabling done in LineCommandCode.
+            Select Case av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.iOHZUdf7kk
+
+                Case 1
+
+                    ' Forms timer ticks arrive through the message loop. Disabling the timer keeps
+                    ' a second tick from running inside ri7ZnxIV85 if that call pumps messages.
+                    Timer1.Enabled = False
+                    If Not av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV Then
+
+                        StatoSemaforoComunicazione(1)
+                        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.ri7ZnxIV85(Me, False)
+
+                        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.iOHZUdf7kk = 0
+                        CommunicationLineEnabled = True
+
+                        ' RYWZSGJcCV is read again because ri7ZnxIV85 can change it. lDjfsUIjaZ
+                        ' runs only when the line came up during that call.
+                        If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV Then
+                            Lu4Z7IfqwyjSY5gVwlD.Cob2y3f4aw849PuX1tD.lDjfsUIjaZ(False)
+                        End If
+                    Else
+                        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.iOHZUdf7kk = 0
+                        CommunicationLineEnabled = True
+                    End If
+
+                    Timer1.Enabled = True
+
+                Case 2
+                    If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV Then
+                        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RRrZGt4KIL()
+                        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.iOHZUdf7kk = 0
+                        CommunicationLineEnabled = True
+                        StatoSemaforoComunicazione(4)
+                        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.AU2ZOUn2KD()
+
+                    Else
+                        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.iOHZUdf7kk = 0
+                        CommunicationLineEnabled = True
+                    End If
+            End Select
+
+            ' There are three display states. When RYWZSGJcCV is false, every button is off. When
+            ' XZtkhBn9EL is set, only Stop is on and the panel is shown. Otherwise both start
+            ' buttons are on.
+            If (Not av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV) Then
+
+                MainPanel.Visible = False
+
+                ' The device ID is read again on every pass, so the button text follows a changed
+                ' value.
+                Dim innerDeviceID As String = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.OTrZeMMlfZ.LeggiDeviceBaseDaRegistro_WITHMultiDeviceID().Trim.ToUpper
+
+                StartWithCurrentDeviceButton.Text = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.TbnfzgnuJR("Asap3MainForm", "BUTTON_START", Nothing) & " " & innerDeviceID
+
+                ' Properties are written only when they differ, so an unchanged state causes no
+                ' repaint on each pass.
+                If StartWithCurrentDeviceButton.Enabled Then
+                    StartWithCurrentDeviceButton.Enabled = False
+                End If
+
+                If SelectDeviceAndStartButton.Enabled Then
+                    SelectDeviceAndStartButton.Enabled = False
+                End If
+
+                If StopButton.Enabled Then
+                    StopButton.Enabled = False
+                End If
+
+                Dim SleepText As String = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.TbnfzgnuJR("frmWinEditor", "ASAP3_DICONNECTEDFROMCOMMUNICATIONSERVER", Nothing)
+
+                If Not ConnectionDetails.Text = SleepText Then
+                    ConnectionDetails.Text = SleepText
+                End If
+
+                ' While RYWZSGJcCV is false, this queues request 1 again, so the next pass through
+                ' the block repeats case 1.
+                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.iOHZUdf7kk = 1
+            ElseIf w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.XZtkhBn9EL Then
+
+                MainPanel.Visible = True
+
+                Dim innerDeviceID As String = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.OTrZeMMlfZ.LeggiDeviceBaseDaRegistro_WITHMultiDeviceID().Trim.ToUpper
+
+                StartWithCurrentDeviceButton.Text = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.TbnfzgnuJR("Asap3MainForm", "BUTTON_START", Nothing) & " " & innerDeviceID
+
+                If StartWithCurrentDeviceButton.Enabled Then
+                    StartWithCurrentDeviceButton.Enabled = False
+                End If
+
+                If SelectDeviceAndStartButton.Enabled Then
+                    SelectDeviceAndStartButton.Enabled = False
+                End If
+
+                If Not StopButton.Enabled Then
+                    StopButton.Enabled = True
+                End If
+
+                Dim ConnectionText As String = ""
+
+                If w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.VD7kLLl8k2 Then
+                    Dim ausysystemname As String = ""
+
+                    If Asap3Shared.AusyName IsNot Nothing Then
+                        ausysystemname = Asap3Shared.AusyName
+                    End If
+
+                    ' In SYSTEMCALL mode the status stays empty until AusyName is known. Other
+                    ' modes show the connected text even with an empty name.
+                    If Asap3Shared.ASAP3CommunicationMode = Asap3Shared.Transport.SYSTEMCALL Then
+                        If ausysystemname <> "" Then
+                            ConnectionText = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.TbnfzgnuJR("frmWinEditor", "ASAP3_CONNECTED", Nothing) & " " & ausysystemname
+                        Else
+                            ConnectionText = ""
+                        End If
+                    Else
+                        ConnectionText = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.TbnfzgnuJR("frmWinEditor", "ASAP3_CONNECTED", Nothing) & " " & ausysystemname
+                    End If
+                Else
+                    ConnectionText = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.TbnfzgnuJR("frmWinEditor", "ASAP3_WAITINGFORCONNECTION", Nothing)
+                End If
+
+                If Not ConnectionDetails.Text = ConnectionText Then
+                    ConnectionDetails.Text = ConnectionText
+                End If
+
+            Else
+                Dim innerDeviceID As String = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.OTrZeMMlfZ.LeggiDeviceBaseDaRegistro_WITHMultiDeviceID().Trim.ToUpper
+
+                StartWithCurrentDeviceButton.Text = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.TbnfzgnuJR("Asap3MainForm", "BUTTON_START", Nothing) & " " & innerDeviceID
+
+                If Not StartWithCurrentDeviceButton.Enabled Then
+                    ' Starting with the current device needs a non-empty device ID.
+                    StartWithCurrentDeviceButton.Enabled = (innerDeviceID.Trim() <> "")
+
+                End If
+
+                If Not SelectDeviceAndStartButton.Enabled Then
+                    SelectDeviceAndStartButton.Enabled = True
+                End If
+
+                If StopButton.Enabled Then
+                    StopButton.Enabled = False
+                End If
+
+                MainPanel.Visible = False
+
+                Dim SleepText As String = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.TbnfzgnuJR("frmWinEditor", "ASAP3_SLEEPMODE", Nothing)
+
+                If Not ConnectionDetails.Text = SleepText Then
+                    ConnectionDetails.Text = SleepText
+                End If
+
+            End If
+
+            av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.AU2ZOUn2KD()
+            av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.HoVZ5qZmjQ()
+
+            If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.SNEZYxwsdG Then
+                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.SNEZYxwsdG = False
+                Try
+                    ' Only a change across the minimized boundary is applied. A stored Maximized
+                    ' value while the form is Normal is left as it is here.
+                    If (Me.WindowState = FormWindowState.Minimized And ProcessAndWindowModule.NumeroInWindowState(av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.J5aZ3FU4vb) <> FormWindowState.Minimized) Or (Me.WindowState <> FormWindowState.Minimized And ProcessAndWindowModule.NumeroInWindowState(av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.J5aZ3FU4vb) = FormWindowState.Minimized) Then
+                        Me.WindowState = ProcessAndWindowModule.NumeroInWindowState(av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.J5aZ3FU4vb)
+                    End If
+                Catch ex As Exception
+                    ' A failure to apply the stored state is logged and dropped. SNEZYxwsdG is
+                    ' already cleared, so it is not retried.
+                    CommonModuleAC.SuperDebugPrint(ex.Message)
+                End Try
+            End If
+
+            ' State 2 sends u4ipXqD7eK(1) once and moves to 3. FormClosing sends u4ipXqD7eK(0)
+            ' only from state 3, so the 0 call always follows an earlier 1 call.
+            Select Case av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.bpmZod5BEF
+                Case 2
+                    R651FHpEp2pwNcmoYuv.SuZMlqpg0AxGsx1Z4Ya.u4ipXqD7eK(1)
+                    av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.bpmZod5BEF = 3
+
+            End Select
+
+            ' Each one-shot flag is cleared before its layout call runs, so a call that throws is
+            ' not repeated on later passes.
+            If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.nEaZT3WKg0 Then
+                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.nEaZT3WKg0 = False
+                If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.DVgZckUiXw Then
+                    av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.DVgZckUiXw = False
+                    FormAndControlModule.maximizeFormWithCeiling(Screen.FromControl(Me), Me, av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.QbqZPDEoHT)
+                End If
+
+            End If
+
+            If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.cCdZXWoUm9 Then
+                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.cCdZXWoUm9 = False
+                FormAndControlModule.TryTopAlignment(Me, av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.R5mZy5OpRR)
+            End If
+
+            If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.MkJZ7RWQFt Then
+                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.MkJZ7RWQFt = False
+                FormAndControlModule.TryLeftAlignment(Me, av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.r1MZbuQ0pS)
+            End If
+
+
+            If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.ty4ZBveAkM Then
+                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.ty4ZBveAkM = False
+                FormAndControlModule.TryHeightAlignment(Me, av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.poYZRbhjug)
+            End If
+
+            If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.Xa0Z1YSbc6 Then
+                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.Xa0Z1YSbc6 = False
+                FormAndControlModule.TryWidthAlignment(Me, av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.MtUZJEN23t)
+            End If
+
+        End If
+
+        ' This check sits outside the throttle, so it is made on every 15 ms tick.
+        If w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.XZtkhBn9EL Then
+            If (My.Computer.Clock.TickCount - av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.cUPZpBst1i) > av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.ynvZZuNdFa Then
+                w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.CO6kyYhcpS() 'close the socket for reopen
+            End If
+        End If
+    End Sub
+#End Region 'Timer
+
+#Region "Toolliks. "
+
+    Private Sub SettingsMenu2_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SettingsMenu2.Click
+        ' Settings open only while XZtkhBn9EL is false. E0DpsEqegw is read after the dialog
+        ' closes, and only 1 shows Panel2.
+        If Not w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.XZtkhBn9EL Then
+            SettingsMenu.ShowDialog()
+
+
+            If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.E0DpsEqegw = 1 Then
+                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.k7vZjjpJZM.Panel2Collapsed = False
+            Else
+                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.k7vZjjpJZM.Panel2Collapsed = True
+            End If
+
+
+        End If
+    End Sub
+
+    Private Sub AboutM_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles AboutM.Click
+        ' The previous value of mxHZCJPYc3 is kept and restored once the modal dialog closes.
+        Dim flagdepra As Boolean = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.mxHZCJPYc3
+        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.mxHZCJPYc3 = True
+        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.ypyZHFZJUK.ShowDialog()
+        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.mxHZCJPYc3 = flagdepra
+    End Sub
+
+    ''' <summary>
+    ''' The order is: release the messaging object created in Load, clear the workspace files, close
+    ''' the UDP link, then close the line if it is open.
+    ''' </summary>
+    Private Sub Asap3MainForm_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.FMtZg3H1PF.Dispose()
+        WorkspaceTransfer.WorkspaceSyncModule.ClearWorkspaceFiles()
+
+        If w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.XZtkhBn9EL Then
+            w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.CnQksUgR9u() 'close the udp
+        End If
+
+        If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV Then
+            av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RRrZGt4KIL()
+        End If
+
+        If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.bpmZod5BEF = 3 Then
+            R651FHpEp2pwNcmoYuv.SuZMlqpg0AxGsx1Z4Ya.u4ipXqD7eK(0)
+            av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.bpmZod5BEF = 4
+        End If
+    End Sub
+
+    Private Sub MainPanel_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MainPanel.Paint
+
+    End Sub
+
+#End Region 'Toolliks.
+
+#Region "Form Sub"
+    ''' <summary>
+    ''' Messaging is set up and the workspace synced before the timer starts, so the first tick
+    ''' finds this state already in place.
+    ''' </summary>
+    Private Sub Asap3MainForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        CommonModuleAC.Register_WM_NORBENIA_x()
+        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.FMtZg3H1PF = New ClsWindowMessaging()
+        Change_BackgroundImage(My.Resources.logo_200_2015)
+
+        If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV Then
+            StatoSemaforoComunicazione(1)
+        Else
+            StatoSemaforoComunicazione(4)
+        End If
+
+        If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.we6ZK4yOBJ Then
+            WorkspaceTransfer.WorkspaceSyncModule.ImportWorkspace()
+        End If
+
+        ' Sync is switched on before the first export.
+        WorkspaceTransfer.WorkspaceSyncModule.SyncEnabled = True
+        WorkspaceTransfer.WorkspaceSyncModule.ExportWorkspace()
+
+
+        Timer1.Enabled = True
+
+    End Sub
+
+    ''' <summary>
+    ''' The colour is set only when it differs. An image is set only while none is present, so later
+    ''' calls never replace an existing image.
+    ''' </summary>
+    Public Sub Change_BackgroundImage(ByVal immagine As System.Drawing.Image)
+        If Me.BackColor <> System.Drawing.Color.FromArgb(139, 169, 227) Then
+            Me.BackColor = System.Drawing.Color.FromArgb(139, 169, 227)
+        End If
+
+        If Me.BackgroundImage Is Nothing Then
+            Me.BackgroundImage = immagine
+        End If
+    End Sub
+#End Region
+
+#Region "COMMON FUNC "
+    Private Sub CommunicationLine_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CommunicationLine.Click
+        LineCommandCode()
+    End Sub
+
+    ''' <summary>
+    ''' This does nothing while RYWZSGJcCV is true. Otherwise the button stays disabled until the
+    ''' timer handles request 1.
+    ''' </summary>
+    Public Sub LineCommandCode()
+        If Not av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV Then
+            av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.iOHZUdf7kk = 1
+            CommunicationLine.Enabled = False
+        End If
+
+    End Sub
+
+    Public Property CommunicationLineEnabled As Boolean
+        Get
+            Return CommunicationLine.Enabled
+        End Get
+        Set(value As Boolean)
+            CommunicationLine.Enabled = value
+        End Set
+    End Property
+
+    Public Property CommunicationLineImage As Image
+        Get
+            Return CommunicationLine.Image
+        End Get
+        Set(value As Image)
+            CommunicationLine.Image = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Only 1 (green) and 4 (red) are handled. Any other value leaves the image, tooltip and
+    ''' XhcZ2JZo7H unchanged.
+    ''' </summary>
+    Public Sub StatoSemaforoComunicazione(ByVal Flag As Integer)
+        Select Case Flag
+
+            Case 1
+
+                Me.CommunicationLineImage = My.Resources.semaforoverde16x16
+
+                SetToolTipText(CommunicationLine, av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.ihWZil197b)
+                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.XhcZ2JZo7H = Flag
+
+            Case 4
+
+                Me.CommunicationLineImage = My.Resources.semafororosso16x16
+
+                SetToolTipText(CommunicationLine, av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.F8aZlfnKLk)
+
+                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.XhcZ2JZo7H = Flag
+
+        End Select
+    End Sub
+#End Region
+
+    Private Sub Asap3MainForm_LocationChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.LocationChanged
+
+    End Sub
+
+    Private Sub Asap3MainForm_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
+        ' FormWindowState values are passed as integers: Normal 0, Minimized 1, Maximized 2.
+        R651FHpEp2pwNcmoYuv.SuZMlqpg0AxGsx1Z4Ya.mZlpyT7se1(CInt(Me.WindowState))
+    End Sub
+
+    Private Sub Asap3MainForm_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ResizeEnd
+        ' ResizeEnd is raised after the user finishes dragging to move or resize the form, so the
+        ' layout is exported once per drag rather than on every step.
+        WorkspaceTransfer.WorkspaceSyncModule.ExportWorkspace()
+    End Sub
+
+    Private Sub StartWithCurrentDeviceButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles StartWithCurrentDeviceButton.Click
+        ' This is the same YrvZxlshdr and kODZqAcagQ pair that the timer runs before handling
+        ' requests.
+        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.YrvZxlshdr = True
+        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.kODZqAcagQ()
+
+        w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.Y7Ek4ap0sk()
+    End Sub
+
+    Private Sub StopButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles StopButton.Click
+        ' Stop has an effect only while XZtkhBn9EL is set.
+        If w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.XZtkhBn9EL Then
+            w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.CnQksUgR9u()
+        End If
+    End Sub
+
+    Private Sub SelectDeviceAndStartButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SelectDeviceAndStartButton.Click
+        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.YrvZxlshdr = True
+        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.kODZqAcagQ()
+        ' Device selection starts only when RYWZSGJcCV is true and XZtkhBn9EL is false.
+        If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV AndAlso w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.XZtkhBn9EL = False AndAlso (w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.XZtkhBn9EL = False) Then
+            w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.moukqPssPc(Me, "", "")
+
+
+        End If
+
+    End Sub
+
+End Class
+End Namespace

@@ -1,0 +1,180 @@
+Namespace IxdeLio
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class Memory_Control
+    Inherits System.Windows.Forms.UserControl
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    Friend WithEvents MainGroup As System.Windows.Forms.GroupBox
+
+    Friend WithEvents MMTransmissionGB As System.Windows.Forms.GroupBox
+
+    Friend WithEvents TActivePanel As System.Windows.Forms.Panel
+    Friend WithEvents NKPanel As System.Windows.Forms.Panel
+    Friend WithEvents NK_layout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents NK_var_layout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents FlashCodeStart As System.Windows.Forms.TextBox
+    Friend WithEvents FlashCodeSize As System.Windows.Forms.TextBox
+    Friend WithEvents Label20 As System.Windows.Forms.Label
+    Friend WithEvents Label21 As System.Windows.Forms.Label
+
+    Friend WithEvents APPPanel As System.Windows.Forms.Panel
+    Friend WithEvents AP_layout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents OKPanel As System.Windows.Forms.Panel
+    Friend WithEvents OK_layout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents TableLayoutPanel1 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents Label25 As System.Windows.Forms.Label
+    Friend WithEvents ManualOffOn As System.Windows.Forms.CheckBox
+    Friend WithEvents AllowRetry As System.Windows.Forms.CheckBox
+    Friend WithEvents mSecPauseAfterACK As System.Windows.Forms.TextBox
+    Friend WithEvents OK_OPZlayout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents Label15 As System.Windows.Forms.Label
+    Friend WithEvents Label16 As System.Windows.Forms.Label
+    Friend WithEvents TogetherWith As System.Windows.Forms.TextBox
+    Friend WithEvents MaxSize As System.Windows.Forms.TextBox
+    Friend WithEvents TestIdDevice As System.Windows.Forms.CheckBox
+    Friend WithEvents OK_sendaddresslayout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents SendStartAddressAndSizeAfterACK As System.Windows.Forms.RadioButton
+    Friend WithEvents SendSizeAfterACK As System.Windows.Forms.RadioButton
+    Friend WithEvents SendStartAddressAndSize As System.Windows.Forms.RadioButton
+    Friend WithEvents OK_generaldata_layout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents TimeOutToCheckSum As System.Windows.Forms.TextBox
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents PacketPacketuSecInterval As System.Windows.Forms.TextBox
+    Friend WithEvents OK_POVlayout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents Label12 As System.Windows.Forms.Label
+    Friend WithEvents G1ScalingShutDownTime As System.Windows.Forms.TextBox
+    Friend WithEvents O1ScalingShutDownTime As System.Windows.Forms.TextBox
+    Friend WithEvents Label14 As System.Windows.Forms.Label
+    Friend WithEvents XA_ShutDownTimeAddressBox As System.Windows.Forms.TextBox
+    Friend WithEvents Label13 As System.Windows.Forms.Label
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents G2ScalingShutDownTime As System.Windows.Forms.TextBox
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents O2ScalingShutDownTime As System.Windows.Forms.TextBox
+    Friend WithEvents TableLayoutPanel2 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents XA_FlashStartAddress As System.Windows.Forms.TextBox
+    Friend WithEvents Label22 As System.Windows.Forms.Label
+    Friend WithEvents ByteOrderComboBox As System.Windows.Forms.ComboBox
+    Friend WithEvents MMAddressGB As System.Windows.Forms.GroupBox
+    Friend WithEvents MainCalibrationParametersGroup As System.Windows.Forms.GroupBox
+    Friend WithEvents TableLayoutPanel7 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents LearnEnable As System.Windows.Forms.CheckBox
+    Friend WithEvents learnGB As System.Windows.Forms.GroupBox
+    Friend WithEvents LearnDataGrid As System.Windows.Forms.DataGridView
+    Friend WithEvents LayOutIndirizzi As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents LabelSize As System.Windows.Forms.Label
+    Friend WithEvents XAV_SizeBox As System.Windows.Forms.TextBox
+    Friend WithEvents LabelStop As System.Windows.Forms.Label
+    Friend WithEvents XA_AMMStopAddress As System.Windows.Forms.TextBox
+    Friend WithEvents XA_AMMStartAddress As System.Windows.Forms.TextBox
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents MMMainGB As System.Windows.Forms.GroupBox
+    Friend WithEvents ToDeviceViaBox As System.Windows.Forms.TextBox
+    Friend WithEvents MainDataLayout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents IDLabel As System.Windows.Forms.Label
+    Friend WithEvents IDBox As System.Windows.Forms.TextBox
+
+    Friend WithEvents ToDeviceViaComboBox As System.Windows.Forms.ComboBox
+
+    Friend WithEvents MemoryMapNavigator As System.Windows.Forms.BindingNavigator
+    Friend WithEvents BindingNavigatorCountItem1 As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents BindingNavigatorMoveFirstItem1 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents BindingNavigatorMovePreviousItem1 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents BindingNavigatorSeparator3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents MemoryMapNavigatorPositionItem As System.Windows.Forms.ToolStripTextBox
+    Friend WithEvents BindingNavigatorSeparator4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents BindingNavigatorMoveNextItem1 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents BindingNavigatorMoveLastItem1 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents BindingNavigatorSeparator5 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents BindingNavigatorAddNewItem As System.Windows.Forms.ToolStripButton
+    Friend WithEvents BindingNavigatorDeleteItem As System.Windows.Forms.ToolStripButton
+    Friend WithEvents MMReceptionGB As System.Windows.Forms.GroupBox
+    Friend WithEvents DowloadParLayout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents Label18 As System.Windows.Forms.Label
+    Friend WithEvents OutputMode As System.Windows.Forms.TextBox
+    Friend WithEvents MaxDownloadBuffer As System.Windows.Forms.TextBox
+    Friend WithEvents Label23 As System.Windows.Forms.Label
+    Friend WithEvents Comparison As System.Windows.Forms.CheckBox
+    Friend WithEvents ReadableByApplicationCheck As System.Windows.Forms.CheckBox
+    Friend WithEvents MaxShutDownTime As System.Windows.Forms.TextBox
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents SRecordGroup As System.Windows.Forms.GroupBox
+    Friend WithEvents SRecordLayout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents SRecordStartAddress As System.Windows.Forms.TextBox
+    Friend WithEvents SRecordMaxSize As System.Windows.Forms.TextBox
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents SRecordFill As System.Windows.Forms.TextBox
+    Friend WithEvents modeLayout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents ModeComboBox As System.Windows.Forms.ComboBox
+    Friend WithEvents ModeLabel As System.Windows.Forms.Label
+    Friend WithEvents DesLayout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents Label11 As System.Windows.Forms.Label
+    Friend WithEvents MemoryItemDescription As System.Windows.Forms.TextBox
+    Friend WithEvents Main_MainLayout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents Pause_Layout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents TableLayoutPanel5 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents Label17 As System.Windows.Forms.Label
+    Friend WithEvents TextBox1 As System.Windows.Forms.TextBox
+    Friend WithEvents ModeBox As System.Windows.Forms.TextBox
+    Friend WithEvents ResetLayout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents XA_ResetECUAddress As System.Windows.Forms.TextBox
+    Friend WithEvents LabelReset As System.Windows.Forms.Label
+    Friend WithEvents IndirizziLetturaEditazione_Layout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents TableLayoutPanel8 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents EditableBox As System.Windows.Forms.CheckBox
+    Friend WithEvents page_layout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents XAV_PageSizeValue As System.Windows.Forms.TextBox
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents ByteUpdateDelay As System.Windows.Forms.TextBox
+    Friend WithEvents Label_calibrationpause As System.Windows.Forms.Label
+    Friend WithEvents IndirizziTrasmissioneCalibrazione_layout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents TableLayoutPanel6 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents Label19 As System.Windows.Forms.Label
+    Friend WithEvents XAV_SizeBox_PermanentWrite As System.Windows.Forms.TextBox
+    Friend WithEvents Label24 As System.Windows.Forms.Label
+    Friend WithEvents XA_AMMStopAddress_PermanentWrite As System.Windows.Forms.TextBox
+    Friend WithEvents XA_AMMStartAddress_PermanentWrite As System.Windows.Forms.TextBox
+    Friend WithEvents Label26 As System.Windows.Forms.Label
+    Friend WithEvents TableLayoutPanel9 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents TableLayoutPanel10 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents XAV_PageSizeValue_PermanentWrite As System.Windows.Forms.TextBox
+    Friend WithEvents Label27 As System.Windows.Forms.Label
+    Friend WithEvents TableLayoutPanel11 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents ByteUpdateDelay_PermanentWrite As System.Windows.Forms.TextBox
+    Friend WithEvents labebudpw As System.Windows.Forms.Label
+    Friend WithEvents ReadOnlyBox As System.Windows.Forms.CheckBox
+    Friend WithEvents ExternalApplicationParametersLayout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents ExternalApplicationLayout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents Label28 As System.Windows.Forms.Label
+    Friend WithEvents ApplicationFileNameLabel As System.Windows.Forms.Label
+    Friend WithEvents BrowseExternalApplicationFile As System.Windows.Forms.Button
+    Friend WithEvents ExternalApplicationFileName As System.Windows.Forms.TextBox
+    Friend WithEvents ExternalApplicationParameters As System.Windows.Forms.TextBox
+    Friend WithEvents BinaryBox As System.Windows.Forms.CheckBox
+    Friend WithEvents AutomaticallyCreateS19CopyOfHdrCptFile As System.Windows.Forms.CheckBox
+    Friend WithEvents MM_tabControl As DevComponents.DotNetBar.TabControl
+    Friend WithEvents TabControlPanel1 As DevComponents.DotNetBar.TabControlPanel
+    Friend WithEvents MainTab As DevComponents.DotNetBar.TabItem
+    Friend WithEvents TabControlPanel2 As DevComponents.DotNetBar.TabControlPanel
+    Friend WithEvents FlashingLayout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents FlashingTab As DevComponents.DotNetBar.TabItem
+    Friend WithEvents TabControlPanel3 As DevComponents.DotNetBar.TabControlPanel
+    Friend WithEvents CalibrationEditLayout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents CalibrationEditingTab As DevComponents.DotNetBar.TabItem
+    Friend WithEvents TabControlPanel4 As DevComponents.DotNetBar.TabControlPanel
+    Friend WithEvents MMainCalibrationParametersTab As DevComponents.DotNetBar.TabItem
+    Friend WithEvents TabControlPanel5 As DevComponents.DotNetBar.TabControlPanel
+    Friend WithEvents MSRecordTab As DevComponents.DotNetBar.TabItem
+    Friend WithEvents Main_MainLayout2 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents Main_flashinglayout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents Main_CalibrationParametersLayout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents Main_SRecordLayout As System.Windows.Forms.TableLayoutPanel
+    Private ToolTip1 As System.Windows.Forms.ToolTip
+    Private currentItemIndex As Integer
+End Class
+End Namespace

@@ -1,0 +1,6 @@
+Namespace IxdeLio
+Partial Class frmELFSymbolsCheck
+    Inherits System.Windows.Forms.Form
+
+End Class
+End Namespace

@@ -1,0 +1,224 @@
+Option Explicit On
+Option Strict Off
+
+Imports ecRange
+Imports ResizerClass
+Imports ECTCoreClassLibrary
+Imports DorroLio
+Imports System.Runtime.InteropServices
+Imports GallaNor.StringModule
+Imports GallaNor.CommonModuleAC
+Imports DevComponents.DotNetBar.Controls
+Imports ECTCustomControlAC.FormComponentAC
+Imports ECTCriptografatore
+Imports ECTCoreClassLibrary.ModuloSQLite
+Imports ECTCustomControlAC
+Imports System.Text.RegularExpressions
+Imports GallaNor.SerialModuleAC
+Imports ECTSCLibrary
+Imports DorroLio.FormModule
+Imports GallaNor
+Imports System.Threading.Thread
+Namespace IxdeLio
+Partial Public Class FrmELFSymbolsCheck
+    Inherits System.Windows.Forms.Form
+
+    Public Sub AggiornaListaVariabili(ByVal Prefisso As String, ByVal NomeDiversoDaDatabase As Boolean)
+
+        ' The structured tab uses the indexed list. Any other tab uses the flat search.
+        If ListsTabControl.SelectedTab.Name = "Strutturata" Then
+            AggiornaListaVariabiliIndice0(Prefisso, NomeDiversoDaDatabase)
+        Else
+            AggiornaListaVariabiliBruta(Prefisso, NomeDiversoDaDatabase)
+        End If
+
+        ' These checks run after either refresh, because panel visibility and scroll-bar state
+        ' depend on the new list.
+        VerificavisibilityUseMaxSize()
+        VerificavisibilityLayoutSize()
+        VerificaVisibilityArrayPortionScrollBar()
+        VerificaAbilitazioneArrayPortionScrollBar()
+    End Sub
+    Public Sub AggiornaListaVariabiliBruta(ByVal Chiave As String, ByVal NomeDiversoDaDatabase As Boolean)
+
+        If SearchModeRegExp.Checked Then
+            AggiornaListaVariabiliBruta_RegExp(Chiave, NomeDiversoDaDatabase)
+        Else
+            AggiornaListaVariabiliBruta_Prefisso(Chiave, NomeDiversoDaDatabase)
+        End If
+
+    End Sub
+
+    Public Sub AggiornaListaVariabiliBruta_RegExp(ByVal Chiave As String, ByVal NomeDiversoDaDatabase As Boolean)
+
+        KXK01XJAARA.ResultsCount.Text = "0"
+        ' Val returns 0 for empty or non-numeric text, so anything below 1 falls back to 100 and
+        ' the box is rewritten to show it.
+        Dim MaxCount As Long = Val(KXK01XJAARA.MaxResultCount.Text)
+        If Not MaxCount >= 1 Then
+            MaxCount = 100
+            KXK01XJAARA.MaxResultCount.Text = "100"
+        End If
+
+        ' An empty key hides the grid and leaves the count at 0 without building a list.
+        If Chiave = "" Then
+            KXK01XJAARA.ListaElfa.Visible = False
+            Exit Sub
+
+        Else
+            KXK01XJAARA.ListaElfa.Visible = True
+        End If
+
+        ' The regular expression is turned into a pattern for the VB Like operator, which does the
+        ' matching below.
+        Dim TESTO As String = SearchTools.SearchPatternModule.RegExpToLikePattern(Chiave)
+        Dim CHIAVEPIENATROVATA As Boolean = False
+        Dim RecordAddress As Integer
+        Dim RecordNByte As Integer
+        Dim DS_ListaBruta As New DataSet
+
+        Dim Dc_ListaBruta As DataColumn
+        Using TAB_ListaBruta As New DataTable("ListaBruta")
+            With TAB_ListaBruta
+                Dc_ListaBruta = AggiungiCampo("Used", ENUM_TYPECODE.String_, Nothing)
+                Dc_ListaBruta.Caption = CoreTools.CoreModule.GetLocalizedText("frmELFSymbolsCheck", "TXT112", Nothing)
+                .Columns.Add(Dc_ListaBruta)
+
+                Dc_ListaBruta = AggiungiCampo("FactoryName", ENUM_TYPECODE.String_, Nothing)
+                Dc_ListaBruta.Caption = CoreTools.CoreModule.GetLocalizedText("frmELFSymbolsCheck", "TXT100", Nothing)
+                .Columns.Add(Dc_ListaBruta)
+
+                Dc_ListaBruta = AggiungiCampo("Address", ENUM_TYPECODE.String_, Nothing)
+                Dc_ListaBruta.Caption = CoreTools.CoreModule.GetLocalizedText("frmELFSymbolsCheck", "TXT101", Nothing)
+                .Columns.Add(Dc_ListaBruta)
+
+                Dc_ListaBruta = AggiungiCampo("NByte", ENUM_TYPECODE.Byte_, Nothing)
+                Dc_ListaBruta.Caption = CoreTools.CoreModule.GetLocalizedText("frmELFSymbolsCheck", "TXT102", Nothing)
+                .Columns.Add(Dc_ListaBruta)
+
+                Dc_ListaBruta = AggiungiCampo("ELFVarType", ENUM_TYPECODE.String_, Nothing)
+                Dc_ListaBruta.Caption = CoreTools.CoreModule.GetLocalizedText("frmELFSymbolsCheck", "TXT103", Nothing)
+                .Columns.Add(Dc_ListaBruta)
+
+                If Chiave <> "" Then
+                    Dim VariablesElf As Integer = UBound(CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale)
+                    For cont = 0 To VariablesElf
+
+                        ' Only symbols whose address lies within ElfAddressMin and ElfAddressMax,
+                        ' both ends included, are considered.
+                        If CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.Address >= ElfTools.ElfModule.ElfAddressMin And CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.Address <= ElfTools.ElfModule.ElfAddressMax Then
+
+                            If CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.Name Like TESTO Then
+
+                                ' An exact match clears every row gathered so far, and the loop
+                                ' ends once it is added, so the table then holds that symbol
+                                ' alone.
+                                If CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.Name = Chiave Then 'exact match has a priority for adding data in list, so everything is deleted
+                                    .Rows.Clear()
+                                End If
+
+                                Dim Dr_List As DataRow = .NewRow
+                                Dr_List.Item("FactoryName") = CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.Name
+                                Dr_List.Item("Address") = "0x" & FixedSizeAddressHex(CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.Address, 4)
+                                Dr_List.Item("NByte") = CStr(CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.byteSize)
+                                Dr_List.Item("ELFVarType") = CStr(CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.flagELFVarType).Trim
+                                .Rows.Add(Dr_List)
+
+                                If CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.Name = Chiave Then
+                                    Exit For
+                                End If
+
+                            End If
+
+                        End If
+
+                        ' The cap is checked on every index, matching or not, so the list stops
+                        ' growing once it reaches MaxResultCount rows.
+                        If .Rows.Count = MaxCount Then Exit For
+
+                    Next
+
+                End If
+
+                DS_ListaBruta.Tables.Add(TAB_ListaBruta)
+
+            End With
+        End Using
+
+        ' Above 100 rows the grid is hidden and a wait cursor is shown while binding. The lines
+        ' after binding undo this on the same row count, so the two always pair up.
+        If DS_ListaBruta.Tables("ListaBruta").Rows.Count > 100 Then
+            KXK01XJAARA.ListaElfa.Visible = False
+            Me.Cursor = Cursors.WaitCursor
+        End If
+
+        Dim SelectedData As Integer = -1
+        Dim LastUSEDData As Integer = -1
+
+        For M = 0 To DS_ListaBruta.Tables("ListaBruta").Rows.Count - 1
+            Dim FiltroListaBruta As String = ""
+            ' The variables table's current view filter is appended, so a symbol counts as used
+            ' only if it matches a row under that filter.
+            If ElfTools.ElfModule.TabellaVariabili.DefaultView.RowFilter <> "" Then FiltroListaBruta = " AND " & ElfTools.ElfModule.TabellaVariabili.DefaultView.RowFilter
+
+            ' Doubling single quotes keeps a name from ending the string early in the Select
+            ' expression, so a'b is searched as 'a''b'.
+            Dim FindGpRow() As DataRow = ElfTools.ElfModule.TabellaVariabili.Select("FactoryName = '" & CStr(DS_ListaBruta.Tables("ListaBruta").Rows(M)("FactoryName")).Replace("'", "''") & "'" & FiltroListaBruta)
+            If FindGpRow.Length > 0 Then
+                DS_ListaBruta.Tables("ListaBruta").Rows(M)("Used") = "X"
+                LastUSEDData = M
+            End If
+            If Chiave = CStr(DS_ListaBruta.Tables("ListaBruta").Rows(M)("FactoryName")) Then
+                CHIAVEPIENATROVATA = True
+                SelectedData = M
+                ' The matched row's NByte is passed twice to SistemaSizeArray, together with a
+                ' count of 1.
+                RecordAddress = Val(DS_ListaBruta.Tables("ListaBruta").Rows(M)("NByte"))
+                RecordNByte = 1
+                Exit For
+            End If
+        Next
+
+        Dim L2 As New List(Of String)
+        CollegaTabellaAGriglia_conOrdinamento(DS_ListaBruta.Tables("ListaBruta"), KXK01XJAARA.ListaElfa, L2)
+
+        ' ELFVarType stays in the table but is not shown in the grid.
+        KXK01XJAARA.ListaElfa.Columns("ELFVarType").Visible = False
+
+        If SelectedData >= 0 Then
+            KXK01XJAARA.ListaElfa.CurrentCell =
+                KXK01XJAARA.ListaElfa.Rows(SelectedData).Cells("FactoryName")
+
+        Else
+            ' Without an exact match, the row after the last used one becomes current. With
+            ' nothing used, LastUSEDData is -1, so row 0 is chosen. If the last row is used, the
+            ' selection is left alone.
+            If LastUSEDData + 1 < KXK01XJAARA.ListaElfa.Rows.Count Then
+                KXK01XJAARA.ListaElfa.CurrentCell =
+                    KXK01XJAARA.ListaElfa.Rows(LastUSEDData + 1).Cells("FactoryName")
+
+            End If
+        End If
+
+        If DS_ListaBruta.Tables("ListaBruta").Rows.Count > 100 Then
+            Me.Cursor = Cursors.Default
+            KXK01XJAARA.ListaElfa.Visible = True
+        End If
+
+        ' Green marks that the key names an existing symbol exactly, and only then is the size
+        ' recomputed. Red means no exact match.
+        If CHIAVEPIENATROVATA Then
+            NewName.BackColor = Color.LightGreen
+            SistemaSizeArray(RecordAddress, RecordAddress, RecordNByte, 1, Val(SizeLab.Text))
+        Else
+            NewName.BackColor = Color.Red
+        End If
+
+        ' The count shown is the number of grid rows, so it never exceeds MaxResultCount.
+        KXK01XJAARA.ResultsCount.Text = Trim(Str(KXK01XJAARA.ListaElfa.Rows.Count))
+        VerificaAbilitazioneComandoAggiorna()
+
+    End Sub
+
+End Class
+End Namespace

@@ -1,0 +1,12 @@
+Public Interface RemotableChartValueGetSetInterface
+
+    ''' <summary>
+    ''' The channel value is returned through the ByRef Value argument, apart from the Boolean
+    ''' result.
+    ''' </summary>
+    Function GetChartingToolChannelValue(ByVal DeviceName As String, ByVal IDSymbol As String, ByVal ChannelName As String, ByRef Value As Double) As Boolean
+    Function SetChartingToolChannelValue(ByVal DeviceName As String, ByVal IDSymbol As String, ByVal ChannelName As String, ByVal Value As Double) As Boolean
+    Function ClearChartingToolChannelValues() As Boolean
+    Function Version() As Int64
+    Property SkipCommunicationCheck As Boolean
+End Interface

@@ -1,0 +1,16 @@
+namespace bravelia.ASAP2.XCP
+{
+    /// <summary>
+    /// XCP over TCP; it adds nothing to the shared Ethernet settings.
+    /// </summary>
+    public sealed class A2LXCP_ON_TCP_IP : A2LXCP_ON_ETHERNET
+    {
+        #region Constructors
+
+        internal A2LXCP_ON_TCP_IP(int startLine) : base(startLine) { }
+
+        public A2LXCP_ON_TCP_IP(A2LXCP_ON_TCP_IP src) : base(src) { }
+
+        #endregion  // Constructors
+    }
+}

@@ -1,0 +1,669 @@
+using System;
+using System.Linq;
+using System.Windows.Forms;
+using System.Data;
+using System.Drawing;
+using Arction.WinForms.Charting;
+using Arction.WinForms.Charting.Axes;
+using Arction.WinForms.Charting.SeriesXY;
+using Arction.WinForms.Charting.Views.ViewXY;
+
+namespace ZentaRio
+{
+	public partial class EFIChart : UserControl
+	{
+		/// <summary>
+		/// Copies the series identified by GUIDs from the main chart onto the overview chart,
+		/// against its first X axis and the given Y axis. Line types 0 to 3 are copied as
+		/// point-line series and 4 to 7 as area series. Any other type leaves the overview chart
+		/// untouched, and its old copy is not removed either.
+		/// </summary>
+		public void ClonedSeriesToZoomChartOnCurrentZoomXAxis(string GUIDs, AxisY axisY2, bool Visible)
+		{
+			Arction.WinForms.Charting.Axes.AxisX axisX = this.overviewChart.ViewXY.XAxes[0];
+			int lineSeriesType = Convert.ToInt32(this.SeriesData.GetLineType(GUIDs));
+			if (lineSeriesType >= 0 && lineSeriesType <= 3)
+			{
+				// Any earlier copy is removed first, so calling this again for the same GUIDs
+				// replaces the copy rather than adding a duplicate.
+				this.RemoveSeriesFromChart(this.overviewChart, GUIDs);
+				// A negative index means the main chart has no line series for these GUIDs. The
+				// overview copy then stays removed and nothing is added.
+				int num2 = this.GetLineSeriesIndex(this.mainChart, GUIDs);
+				if (num2 >= 0)
+				{
+					PointLineSeries pointLineSeries = this.mainChart.ViewXY.PointLineSeries[num2];
+					PointLineSeries pointLineSeries2 = new PointLineSeries(this.overviewChart.ViewXY, axisX, axisY2);
+					pointLineSeries2.LineStyle.AntiAliasing = LineAntialias.None;
+					pointLineSeries2.Tag = pointLineSeries.Tag;
+					pointLineSeries2.LineStyle.Width = pointLineSeries.LineStyle.Width;
+					// Point markers are sized one pixel larger than the line width, so a 2 px line
+					// gets 3 x 3 markers.
+					pointLineSeries2.PointStyle.Width = pointLineSeries.LineStyle.Width + 1f;
+					pointLineSeries2.PointStyle.Height = pointLineSeries.LineStyle.Width + 1f;
+					pointLineSeries2.LineStyle.Color = pointLineSeries.LineStyle.Color;
+					pointLineSeries2.PointStyle.Color1 = pointLineSeries.LineStyle.Color;
+					pointLineSeries2.PointStyle.Color2 = pointLineSeries.LineStyle.Color;
+					pointLineSeries2.PointStyle.Color3 = pointLineSeries.LineStyle.Color;
+					pointLineSeries2.MouseInteraction = false;
+					// The screen's working-area width in pixels is the point budget. A series
+					// shorter than that is copied whole; a longer one keeps every step-th point.
+					double width = Screen.FromControl(this).WorkingArea.Width;
+					if (pointLineSeries.Points.Length < width)
+					{
+						pointLineSeries2.AddPoints(pointLineSeries.Points, false);
+					}
+					else
+					{
+						double[] xvalues = pointLineSeries.GetXValues();
+						double[] yvalues = pointLineSeries.GetYValues();
+						// The step is the truncated ratio of points to pixels. For example, 5000
+						// points on a 1920 px screen gives a step of 2, and indices 0, 2, 4 ...
+						// 4998 keep 2500 points. This branch runs only when there are at least as
+						// many points as pixels, so the step is already at least 1.
+						int num3 = (int)(pointLineSeries.Points.Length / width);
+						if (num3 < 1)
+						{
+							num3 = 1;
+						}
+						double[] array = new double[0];
+						double[] array2 = new double[0];
+						// The buffer holds twice the width because the kept count, ceil(length /
+						// step), stays below 2 x width whenever step is floor(length / width) and
+						// at least 1. In the example, 2500 points fit in 3840 slots.
+						Array.Resize<double>(ref array, (int)(width * 2.0));
+						Array.Resize<double>(ref array2, (int)(width * 2.0));
+						// The write index starts at -1 because it is incremented before each
+						// store. After the loop, num4 + 1 is the number of points written, and the
+						// arrays are trimmed to that count.
+						int num4 = -1;
+						int num5 = 0;
+						while (num5 < pointLineSeries.Points.Length)
+						{
+							num4++;
+							array[num4] = xvalues[num5];
+							array2[num4] = yvalues[num5];
+							num5 += num3;
+						}
+						Array.Resize<double>(ref array, num4 + 1);
+						Array.Resize<double>(ref array2, num4 + 1);
+						pointLineSeries2.AddPoints(array, array2, false);
+					}
+					pointLineSeries2.Visible = Visible;
+					this.overviewChart.ViewXY.PointLineSeries.Add(pointLineSeries2);
+				}
+			}
+			else if (lineSeriesType >= 4 && lineSeriesType <= 7)
+			{
+				this.RemoveSeriesFromChart(this.overviewChart, GUIDs);
+				int num6 = this.GetAreaSeriesIndex(this.mainChart, GUIDs);
+				if (num6 >= 0)
+				{
+					AreaSeries areaSeries = this.mainChart.ViewXY.AreaSeries[num6];
+					AreaSeries areaSeries2 = new AreaSeries(this.overviewChart.ViewXY, axisX, axisY2);
+					areaSeries2.Tag = areaSeries.Tag;
+					areaSeries2.LineStyle.Width = areaSeries.LineStyle.Width;
+					areaSeries2.PointStyle.Width = areaSeries.LineStyle.Width + 1f;
+					areaSeries2.PointStyle.Height = areaSeries.LineStyle.Width + 1f;
+					areaSeries2.PointStyle.Color1 = areaSeries.LineStyle.Color;
+					areaSeries2.PointStyle.Color2 = areaSeries.LineStyle.Color;
+					areaSeries2.PointStyle.Color3 = areaSeries.LineStyle.Color;
+					areaSeries2.LineStyle.Color = areaSeries.LineStyle.Color;
+					// The fill runs from the line colour mixed halfway toward white to the line
+					// colour mixed halfway toward black, both at alpha 200, so the area stays
+					// partly transparent over the grid.
+					areaSeries2.Fill.Color = ChartTools.CalcGradient(Color.FromArgb(200, Color.White), Color.FromArgb(200, areaSeries.LineStyle.Color), 50.0);
+					areaSeries2.Fill.GradientColor = ChartTools.CalcGradient(Color.FromArgb(200, Color.Black), Color.FromArgb(200, areaSeries.LineStyle.Color), 50.0);
+					areaSeries2.BaseValue = areaSeries.BaseValue;
+					areaSeries2.MouseInteraction = false;
+					double width2 = Screen.FromControl(this).WorkingArea.Width;
+					if (areaSeries.Points.Length < width2)
+					{
+						// The point array is cloned so that the overview series gets its own array
+						// instead of sharing the main series' array.
+						areaSeries2.AddValues((AreaSeriesPoint[])areaSeries.Points.Clone());
+					}
+					else
+					{
+						double[] xvalues2 = areaSeries.Points.Select(p => p.X).ToArray();
+						double[] yvalues2 = areaSeries.Points.Select(p => p.Y).ToArray();
+						// This uses the same thinning rule as the point-line branch. With a 1920
+						// px screen and 4000 points, the step is 2 and 2000 points are kept.
+						int num7 = (int)(areaSeries.Points.Length / width2);
+						if (num7 < 1)
+						{
+							num7 = 1;
+						}
+						AreaSeriesPoint[] array3 = new AreaSeriesPoint[0];
+						Array.Resize<AreaSeriesPoint>(ref array3, (int)(width2 * 2.0));
+						int length = areaSeries.Points.Length;
+						int num8 = -1;
+						int num9 = 0;
+						while (num9 < length)
+						{
+							num8++;
+							// X and Y are assigned directly on the array elements, which were
+							// default-initialised by the resize.
+							array3[num8].X = xvalues2[num9];
+							array3[num8].Y = yvalues2[num9];
+							num9 += num7;
+						}
+						Array.Resize<AreaSeriesPoint>(ref array3, num8 + 1);
+						areaSeries2.AddValues(array3);
+					}
+					areaSeries2.Visible = Visible;
+					this.overviewChart.ViewXY.AreaSeries.Add(areaSeries2);
+				}
+			}
+		}
+
+		/// <summary>
+		/// Attaches or detaches OnBeforeRendering, and the flag records whether it is attached. The
+		/// flag check stops a second attach, which would make the handler run twice per event.
+		/// Detaching an unattached handler does nothing. All the Set...Enabled methods below follow
+		/// this same pattern, each with its own flag, so that flag must change only through its
+		/// setter.
+		/// </summary>
+		private void SetBeforeRenderingEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.mainChart.BeforeRendering -= new LightningChartUltimate.BeforeRenderingEventHandler(this.OnBeforeRendering);
+			}
+			else if (!this.beforeRenderingAttached)
+			{
+				this.mainChart.BeforeRendering += new LightningChartUltimate.BeforeRenderingEventHandler(this.OnBeforeRendering);
+			}
+			this.beforeRenderingAttached = enabled;
+		}
+
+		private void SetSizeChangedEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.mainChart.SizeChanged -= new EventHandler(this.OnFormSizeChanged);
+			}
+			else if (!this.isAutoScaled)
+			{
+				this.mainChart.SizeChanged += new EventHandler(this.OnFormSizeChanged);
+			}
+			this.isAutoScaled = enabled;
+		}
+
+		private void SetZoomedEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.mainChart.ViewXY.Zoomed -= new Arction.WinForms.Charting.Views.ViewXY.ViewXY.ZoomedEventHandler(this.OnXAxisZoomed);
+			}
+			else if (!this.isMoveInProgress)
+			{
+				this.mainChart.ViewXY.Zoomed += new Arction.WinForms.Charting.Views.ViewXY.ViewXY.ZoomedEventHandler(this.OnXAxisZoomed);
+			}
+			this.isMoveInProgress = enabled;
+		}
+
+		private void SetXAxisRangeChangedEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.mainChart.ViewXY.XAxes[0].RangeChanged -= new Arction.WinForms.Charting.Axes.AxisBase.RangeChangedEventHandler(this.OnZoomRangeChanged);
+			}
+			else if (!this.isScrollLocked)
+			{
+				this.mainChart.ViewXY.XAxes[0].RangeChanged += new Arction.WinForms.Charting.Axes.AxisBase.RangeChangedEventHandler(this.OnZoomRangeChanged);
+			}
+			this.isScrollLocked = enabled;
+		}
+
+		private void SetPrimaryMouseDownEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.mainChart.MouseDown -= new MouseEventHandler(this.OnChartMouseDown);
+			}
+			else if (!this.isRedrawPending)
+			{
+				this.mainChart.MouseDown += new MouseEventHandler(this.OnChartMouseDown);
+			}
+			this.isRedrawPending = enabled;
+		}
+
+		private void SetPrimaryMouseUpEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.mainChart.MouseUp -= new MouseEventHandler(this.OnChartMouseUp);
+			}
+			else if (!this.isSelectionChanged)
+			{
+				this.mainChart.MouseUp += new MouseEventHandler(this.OnChartMouseUp);
+			}
+			this.isSelectionChanged = enabled;
+		}
+
+		private void SetPrimaryMouseMoveEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.mainChart.MouseMove -= new MouseEventHandler(this.OnChartMouseMove);
+			}
+			else if (!this.isChannelsCompacted)
+			{
+				this.mainChart.MouseMove += new MouseEventHandler(this.OnChartMouseMove);
+			}
+			this.isChannelsCompacted = enabled;
+		}
+
+		private void SetPrimaryMouseWheelEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.mainChart.MouseWheel -= new MouseEventHandler(this.OnChartMouseWheel);
+			}
+			else if (!this.isDetailsCompacted)
+			{
+				this.mainChart.MouseWheel += new MouseEventHandler(this.OnChartMouseWheel);
+			}
+			this.isDetailsCompacted = enabled;
+		}
+
+		private void SetPrimaryMouseDoubleClickEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.mainChart.MouseDoubleClick -= new MouseEventHandler(this.OnChartClick);
+			}
+			else if (!this.isGridFocused)
+			{
+				this.mainChart.MouseDoubleClick += new MouseEventHandler(this.OnChartClick);
+			}
+			this.isGridFocused = enabled;
+		}
+
+		private void SetPrimaryPreviewKeyDownEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.mainChart.PreviewKeyDown -= new PreviewKeyDownEventHandler(this.OnPreviewKeyDown);
+			}
+			else if (!this.isTooltipVisible)
+			{
+				this.mainChart.PreviewKeyDown += new PreviewKeyDownEventHandler(this.OnPreviewKeyDown);
+			}
+			this.isTooltipVisible = enabled;
+		}
+
+		/// <summary>
+		/// LineSeriesCursors[0] must exist on the main chart, or the indexer throws.
+		/// </summary>
+		private void SetPrimaryCursor0PositionEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.mainChart.ViewXY.LineSeriesCursors[0].PositionChanged -= new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnMainPositionChanged);
+			}
+			else if (!this.isEventLineVisible)
+			{
+				this.mainChart.ViewXY.LineSeriesCursors[0].PositionChanged += new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnMainPositionChanged);
+			}
+			this.isEventLineVisible = enabled;
+		}
+
+		private void SetPrimaryCursor0MouseDownEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.mainChart.ViewXY.LineSeriesCursors[0].MouseDown -= new MouseEventHandler(this.OnMainChartMouseDownFirst);
+			}
+			else if (!this.isAnnotationVisible)
+			{
+				this.mainChart.ViewXY.LineSeriesCursors[0].MouseDown += new MouseEventHandler(this.OnMainChartMouseDownFirst);
+			}
+			this.isAnnotationVisible = enabled;
+		}
+
+		private void SetPrimaryCursor0MouseUpEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.mainChart.ViewXY.LineSeriesCursors[0].MouseUp -= new MouseEventHandler(this.OnZoomChartMouseDownFirst);
+			}
+			else if (!this.isPanelCollapsed)
+			{
+				this.mainChart.ViewXY.LineSeriesCursors[0].MouseUp += new MouseEventHandler(this.OnZoomChartMouseDownFirst);
+			}
+			this.isPanelCollapsed = enabled;
+		}
+
+		/// <summary>
+		/// LineSeriesCursors[1] must exist on the main chart.
+		/// </summary>
+		private void SetPrimaryCursor1PositionEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.mainChart.ViewXY.LineSeriesCursors[1].PositionChanged -= new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.mainChart_LineSeriesCursors_1_PositionChanged);
+			}
+			else if (!this.isNavigationEnabled)
+			{
+				this.mainChart.ViewXY.LineSeriesCursors[1].PositionChanged += new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.mainChart_LineSeriesCursors_1_PositionChanged);
+			}
+			this.isNavigationEnabled = enabled;
+		}
+
+		private void SetPrimaryCursor1MouseDownEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.mainChart.ViewXY.LineSeriesCursors[1].MouseDown -= new MouseEventHandler(this.OnMainChartMouseDownSecond);
+			}
+			else if (!this.isZoomResetNeeded)
+			{
+				this.mainChart.ViewXY.LineSeriesCursors[1].MouseDown += new MouseEventHandler(this.OnMainChartMouseDownSecond);
+			}
+			this.isZoomResetNeeded = enabled;
+		}
+
+		private void SetPrimaryCursor1MouseUpEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.mainChart.ViewXY.LineSeriesCursors[1].MouseUp -= new MouseEventHandler(this.OnZoomChartMouseDownSecond);
+			}
+			else if (!this.isLegendVisible)
+			{
+				this.mainChart.ViewXY.LineSeriesCursors[1].MouseUp += new MouseEventHandler(this.OnZoomChartMouseDownSecond);
+			}
+			this.isLegendVisible = enabled;
+		}
+
+		private void SetSecondaryMouseDoubleClickEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.overviewChart.MouseDoubleClick -= new MouseEventHandler(this.OnOverviewMouseDown);
+			}
+			else if (!this.isAxisLabelsVisible)
+			{
+				this.overviewChart.MouseDoubleClick += new MouseEventHandler(this.OnOverviewMouseDown);
+			}
+			this.isAxisLabelsVisible = enabled;
+		}
+
+		private void SetSecondaryPreviewKeyDownEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.overviewChart.PreviewKeyDown -= new PreviewKeyDownEventHandler(this.OnPreviewKeyDown2);
+			}
+			else if (!this.isTitleVisible)
+			{
+				this.overviewChart.PreviewKeyDown += new PreviewKeyDownEventHandler(this.OnPreviewKeyDown2);
+			}
+			this.isTitleVisible = enabled;
+		}
+
+		private void SetSecondaryResizeEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.overviewChart.Resize -= new EventHandler(this.OnCursorSyncRequested);
+			}
+			else if (!this.isToolbarEnabled)
+			{
+				this.overviewChart.Resize += new EventHandler(this.OnCursorSyncRequested);
+			}
+			this.isToolbarEnabled = enabled;
+		}
+
+		/// <summary>
+		/// The overview chart needs at least two line-series cursors for this method and the
+		/// cursor-1 methods below.
+		/// </summary>
+		private void SetSecondaryCursor0PositionEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.overviewChart.ViewXY.LineSeriesCursors[0].PositionChanged -= new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnPrimaryCursorMovedFirst);
+			}
+			else if (!this.isSaveEnabled)
+			{
+				this.overviewChart.ViewXY.LineSeriesCursors[0].PositionChanged += new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnPrimaryCursorMovedFirst);
+			}
+			this.isSaveEnabled = enabled;
+		}
+
+		private void SetSecondaryCursor0MouseClickEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.overviewChart.ViewXY.LineSeriesCursors[0].MouseClick -= new MouseEventHandler(this.zoomChart_LineSeriesCursors_0_MouseClick);
+			}
+			else if (!this.isExportEnabled)
+			{
+				this.overviewChart.ViewXY.LineSeriesCursors[0].MouseClick += new MouseEventHandler(this.zoomChart_LineSeriesCursors_0_MouseClick);
+			}
+			this.isExportEnabled = enabled;
+		}
+
+		private void SetSecondaryCursor1PositionEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.overviewChart.ViewXY.LineSeriesCursors[1].PositionChanged -= new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnPrimaryCursorMovedSecond);
+			}
+			else if (!this.isPrintEnabled)
+			{
+				this.overviewChart.ViewXY.LineSeriesCursors[1].PositionChanged += new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnPrimaryCursorMovedSecond);
+			}
+			this.isPrintEnabled = enabled;
+		}
+
+		private void SetSecondaryCursor1MouseClickEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.overviewChart.ViewXY.LineSeriesCursors[1].MouseClick -= new MouseEventHandler(this.OnSecondaryMouseDownSecond);
+			}
+			else if (!this.isUndoEnabled)
+			{
+				this.overviewChart.ViewXY.LineSeriesCursors[1].MouseClick += new MouseEventHandler(this.OnSecondaryMouseDownSecond);
+			}
+			this.isUndoEnabled = enabled;
+		}
+
+		/// <summary>
+		/// Bands[0] of the overview chart must exist. SetBandsVisible leaves this band's visibility
+		/// alone.
+		/// </summary>
+		private void SetSecondaryBand0ValuesChangedEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.overviewChart.ViewXY.Bands[0].ValuesChanged -= new Arction.WinForms.Charting.SeriesXY.Band.ValuesChangedEventHandler(this.OnBandValuesChanged);
+			}
+			else if (!this.isHighlightEnabled)
+			{
+				this.overviewChart.ViewXY.Bands[0].ValuesChanged += new Arction.WinForms.Charting.SeriesXY.Band.ValuesChangedEventHandler(this.OnBandValuesChanged);
+			}
+			this.isHighlightEnabled = enabled;
+		}
+
+		private void SetSecondaryBand0MouseClickEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.overviewChart.ViewXY.Bands[0].MouseClick -= new MouseEventHandler(this.OnMouseWheelCommitZoom);
+			}
+			else if (!this.isGridVisible)
+			{
+				this.overviewChart.ViewXY.Bands[0].MouseClick += new MouseEventHandler(this.OnMouseWheelCommitZoom);
+			}
+			this.isGridVisible = enabled;
+		}
+
+		/// <summary>
+		/// The marker is chosen by the current value of cursorUpdateCount. That value must stay the
+		/// same between attaching and detaching, or the detach reaches a different marker and the
+		/// first handler stays attached.
+		/// </summary>
+		private void SetPrimaryMarkerMovedEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.overviewChart.ViewXY.ChartEventMarkers[this.cursorUpdateCount].MovedByMouse -= new MouseEventHandler(this.StatItemMarker_MovedByMouse);
+			}
+			else if (!this.isChartRefreshing)
+			{
+				this.overviewChart.ViewXY.ChartEventMarkers[this.cursorUpdateCount].MovedByMouse += new MouseEventHandler(this.StatItemMarker_MovedByMouse);
+			}
+			this.isChartRefreshing = enabled;
+		}
+
+		/// <summary>
+		/// The same rule applies to bottomMarkerIndex: the index must be unchanged between attach
+		/// and detach.
+		/// </summary>
+		private void SetSecondaryMarkerMovedEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.overviewChart.ViewXY.ChartEventMarkers[this.bottomMarkerIndex].MovedByMouse -= new MouseEventHandler(this.StatItemMarker_MovedByMouse);
+			}
+			else if (!this.isSplitterMoving)
+			{
+				this.overviewChart.ViewXY.ChartEventMarkers[this.bottomMarkerIndex].MovedByMouse += new MouseEventHandler(this.StatItemMarker_MovedByMouse);
+			}
+			this.isSplitterMoving = enabled;
+		}
+
+		private void SetPrimaryMarkerMouseClickEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.overviewChart.ViewXY.ChartEventMarkers[this.cursorUpdateCount].MouseClick -= new MouseEventHandler(this.OnMouseUpCommitZoom);
+			}
+			else if (!this.isChannelSelected)
+			{
+				this.overviewChart.ViewXY.ChartEventMarkers[this.cursorUpdateCount].MouseClick += new MouseEventHandler(this.OnMouseUpCommitZoom);
+			}
+			this.isChannelSelected = enabled;
+		}
+
+		private void SetSecondaryMarkerMouseClickEnabled(bool enabled)
+		{
+			if (!enabled)
+			{
+				this.overviewChart.ViewXY.ChartEventMarkers[this.bottomMarkerIndex].MouseClick -= new MouseEventHandler(this.OnMouseUpCommitZoom);
+			}
+			else if (!this.nFPO3EnUcin)
+			{
+				this.overviewChart.ViewXY.ChartEventMarkers[this.bottomMarkerIndex].MouseClick += new MouseEventHandler(this.OnMouseUpCommitZoom);
+			}
+			this.nFPO3EnUcin = enabled;
+		}
+
+		/// <summary>
+		/// Overview band 0 is skipped, so it keeps its own visibility. All bands on the main chart
+		/// are switched.
+		/// </summary>
+		private void SetBandsVisible(bool _visible)
+		{
+			for (int i = 1; i < this.overviewChart.ViewXY.Bands.Count; i++)
+			{
+				this.overviewChart.ViewXY.Bands[i].Visible = _visible;
+			}
+			foreach (Band band in this.mainChart.ViewXY.Bands)
+			{
+				band.Visible = _visible;
+			}
+		}
+
+		/// <summary>
+		/// Each chart is updated inside its own Begin/End pair, so the changes are drawn once per
+		/// chart instead of once per property.
+		/// </summary>
+		public void RegenXAxisGridLines()
+		{
+			this.BeginPrimaryChartUpdate();
+			foreach (Arction.WinForms.Charting.Axes.AxisX axisX in this.mainChart.ViewXY.XAxes)
+			{
+				this.ApplyXAxisGridColor(axisX);
+				this.ApplyXAxisGridVisibility(axisX);
+			}
+			this.EndPrimaryChartUpdate();
+			this.BeginSecondaryChartUpdate();
+			foreach (Arction.WinForms.Charting.Axes.AxisX axisX2 in this.overviewChart.ViewXY.XAxes)
+			{
+				this.ApplyXAxisGridColor(axisX2);
+				this.ApplyXAxisGridVisibility(axisX2);
+			}
+			this.EndSecondaryChartUpdate();
+		}
+
+		/// <summary>
+		/// Only Y axes from SegmentCount onward are restyled. The first SegmentCount axes keep
+		/// their current grid settings. Only the main chart is affected.
+		/// </summary>
+		public void RegenYAxesGridLines()
+		{
+			this.BeginPrimaryChartUpdate();
+			for (int i = 0; i < this.mainChart.ViewXY.YAxes.Count; i++)
+			{
+				if (i >= this.SegmentCount)
+				{
+					this.ApplyYAxisGridColor(this.mainChart.ViewXY.YAxes[i]);
+					this.ApplyYAxisGridVisibility(this.mainChart.ViewXY.YAxes[i]);
+				}
+			}
+			this.EndPrimaryChartUpdate();
+		}
+
+		private void ApplyXAxisGridColor(Arction.WinForms.Charting.Axes.AxisX axisX)
+		{
+			axisX.MinorGrid.Color = this.AxisGridLineColor;
+			axisX.MajorGrid.Color = this.AxisGridLineColor;
+			axisX.MajorDivTickStyle.Color = this.AxisGridLineColor;
+			axisX.MinorDivTickStyle.Color = this.AxisGridLineColor;
+		}
+
+		private void ApplyYAxisGridColor(AxisY axisY)
+		{
+			axisY.MinorGrid.Color = this.AxisGridLineColor;
+			axisY.MajorGrid.Color = this.AxisGridLineColor;
+			axisY.MajorDivTickStyle.Color = this.AxisGridLineColor;
+			axisY.MinorDivTickStyle.Color = this.AxisGridLineColor;
+		}
+
+		/// <summary>
+		/// Minor grid lines are always hidden here. Only the major grid follows ShowYAxesGridLines.
+		/// </summary>
+		private void ApplyYAxisGridVisibility(AxisY axisY)
+		{
+			axisY.MinorGrid.Visible = false;
+			axisY.MajorGrid.Visible = this.ShowYAxesGridLines;
+		}
+
+		/// <summary>
+		/// As with the Y axes, the minor grid is always off and the major grid follows
+		/// ShowXAxisGridLines.
+		/// </summary>
+		private void ApplyXAxisGridVisibility(Arction.WinForms.Charting.Axes.AxisX axisX)
+		{
+			axisX.MinorGrid.Visible = false;
+			axisX.MajorGrid.Visible = this.ShowXAxisGridLines;
+		}
+
+		/// <summary>
+		/// The dialog is modal, so ApplyGraphicalModes runs only after it closes. It runs whatever
+		/// the dialog result is, including on cancel.
+		/// </summary>
+		private void OnSettingsClicked(object sender, EventArgs e)
+		{
+			ConfigurationForm configurationForm = new ConfigurationForm(this.seriesGrid, ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj);
+			configurationForm.ShowDialog(this);
+			this.ApplyGraphicalModes();
+		}
+	}
+}

@@ -1,0 +1,6 @@
+Namespace MelriZa
+Partial Class frmLog
+    Inherits System.Windows.Forms.Form
+
+End Class
+End Namespace

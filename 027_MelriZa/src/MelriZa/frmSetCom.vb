@@ -1,0 +1,606 @@
+Imports GallaNor
+
+Namespace MelriZa
+''' <summary>
+''' Classe di tipo form utilizzata per settare alcuni settaggi chiave per le connessioni dei dispositivi da parte di utente
+''' </summary>
+''' <remarks></remarks>
+Public Class frmSetCom
+
+    'variabile utilizzata per capire se il form è caricato
+    Dim FormCaricato As Boolean
+
+    ''' <summary>
+    ''' Evento al caricamento della form
+    '''  carica le impostazioni nella form
+    ''' </summary>
+    ''' <param name="sender"></param>
+    ''' <param name="e"></param>
+    ''' <remarks></remarks>
+    Private Sub frmSetCom_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Carico_lingua_form(formUI.UIlang, AppData.LinguaPRINCIPALESTRINGHE, Me, Me.Name, True)
+        ListaCOM_AMC.Items.Clear()
+        ListaCOM_ASAP.Items.Clear()
+        ListaCOM_AMC.Items.Add(" -")
+        ' The leading space makes " -" sort before every "COM" name in the sorted lists. It
+        ' therefore stays at index 0, which the load code selects to mean no port.
+        ListaCOM_ASAP.Items.Add(" -")
+        ' Only names starting with "COM" are listed, because the selection handlers read the port
+        ' number from the text after "COM".
+        For Each i As String In My.Computer.Ports.SerialPortNames
+            If i.StartsWith("COM") Then
+                ListaCOM_AMC.Items.Add(i)
+                ListaCOM_ASAP.Items.Add(i)
+            End If
+        Next
+        ' Hiding the advanced serial group does not stop its values from being loaded here and
+        ' saved on OK.
+        If Not AppConfig.EnableAdvancedSerialSettings Then f6.Visible = False
+        If AppConfig.EnableProgrammerMode Then RuntimeOptions.ActivateProgrammerMode()
+        Gestione_frmSetCom_LOAD_FRMSETCOM()
+        FormCaricato = True
+    End Sub
+
+    ''' <summary>
+    ''' Evento per la ricezione della pressione dei tasti, attualmente utilizzato solo per sapere quando viene premuto il tasto "escape" che termina il form e ritorna il controllo alla form chiamante
+    ''' </summary>
+    ''' <param name="sender"></param>
+    ''' <param name="e"></param>
+    ''' <remarks></remarks>
+    Private Sub MelriZa_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+        Select Case e.KeyCode
+            Case Keys.Escape
+                ' KeyPreview is on, so the form sees Escape whichever control has focus. It closes
+                ' only once Load has finished, and it closes directly rather than through the
+                ' cancel routine.
+                If FormCaricato Then Me.Close()
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' funzione che abilita o disabilita i controlli riguardanti le impostazioni delle seriali 
+    ''' </summary>
+    ''' <param name="valore">se valore = vero abilita tutti i controlli se invece è falso li disabilita</param>
+    ''' <remarks></remarks>
+    Public Sub AbilitaDisabilitaSeriali(ByVal valore As Boolean)
+        ' Only the lists and baud buttons change state. Their group boxes and the TCP controls are
+        ' left as they are.
+        ListaCOM_AMC.Enabled = valore
+        ListaCOM_ASAP.Enabled = valore
+        BaudRate_0.Enabled = valore
+        BaudRate_1.Enabled = valore
+        BaudRateASAP_0.Enabled = valore
+        BaudRateASAP_1.Enabled = valore
+        BaudRateASAP_2.Enabled = valore
+        BaudRateASAP_3.Enabled = valore
+        BaudRateASAP_4.Enabled = valore
+        BaudRateASAP_5.Enabled = valore
+        Verifica_abilitazioni_porte_seriali()
+    End Sub
+
+    ''' <summary>
+    ''' Gestisce il cambiamento della selezione della com per la porta asap
+    ''' </summary>
+    ''' <param name="index"></param>
+    ''' <remarks></remarks>
+    Public Sub Gestione_frmSetCom_CHANGE_COM_ASAP(ByVal index As Integer)
+        ' This public routine tests Enabled itself, so calling it while the form is loading writes
+        ' nothing.
+        If Not Me.Enabled Then Exit Sub
+        AppData.AsapComPort = index
+        Verifica_abilitazioni_porte_seriali()
+    End Sub
+
+    ''' <summary>
+    ''' Gestisce il cambiamento della selezione del baud per la porta asap
+    ''' </summary>
+    ''' <param name="index"></param>
+    ''' <remarks></remarks>
+    Public Sub Gestione_frmSetCom_CHANGE_BAUD_ASAP(ByVal index As Integer)
+        If Not Me.Enabled Then Exit Sub
+        AppData.AsapBaudRate = index
+    End Sub
+
+    ''' <summary>
+    ''' Gestisce il cambiamento della selezione della com 
+    ''' <param name="index">porta selezionata</param>
+    ''' </summary>
+    ''' <remarks></remarks>
+    Public Sub Gestione_frmSetCom_CHANGE_COM(ByVal index As Integer)
+        If Not Me.Enabled Then Exit Sub
+        AppData.ComPort = index
+        Verifica_abilitazioni_porte_seriali()
+    End Sub
+
+    ''' <summary>
+    ''' Gestisce il cambiamento della selezione del baud
+    ''' <param name="index">baud selezionato</param>
+    ''' </summary>
+    ''' <remarks></remarks>
+    Public Sub Gestione_frmSetCom_CHANGE_BAUD(ByVal index As Integer)
+        If Not Me.Enabled Then Exit Sub
+        AppData.BaudRate = index
+    End Sub
+
+    ''' <summary>
+    ''' Gestisce la chiusura del form dopo che è stato premuto il pulsante ok
+    ''' </summary>
+    ''' <remarks></remarks>
+    Public Sub Gestione_frmSetCom_EXIT()
+        '------------------------------------------
+        Dim prevval As Double
+        '------------------------------------------
+        formUI.RemoteDeviceManager.SetGeneralSetting("SerialPortAddress", New JalroTec(AppData.ComPort.ToString))
+        ' The port and baud indexes already sit in AppData from the change handlers. Here all four
+        ' are stored as the general settings that the cancel path reads back.
+        formUI.RemoteDeviceManager.SetGeneralSetting("SerialPortBaudRate", New JalroTec(AppData.BaudRate.ToString))
+        formUI.RemoteDeviceManager.SetGeneralSetting("ASAPSerialPortAddress", New JalroTec(AppData.AsapComPort.ToString))
+        formUI.RemoteDeviceManager.SetGeneralSetting("ASAPSerialPortBaudRate", New JalroTec(AppData.AsapBaudRate.ToString))
+        AppData.LearnEnabled = BoolToInt01(learnEnable.Checked)
+        formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "Learn", "Enabled", AppData.LearnEnabled, False, False)
+        RuntimeOptions.LOG_SAVE_CUSTOM = CustomLogSaveCheck.Checked
+        RuntimeOptions.CancellaChannelsTagNotInRecording = RemoveDuplicateChannelsFromRecordingCheck.Checked
+        If RuntimeOptions.LOG_SAVE_CUSTOM Then
+            formUI.RemoteDeviceManager.SetGeneralSetting("CustomLogFileName", New JalroTec(Boolean.TrueString))
+        Else
+            formUI.RemoteDeviceManager.SetGeneralSetting("CustomLogFileName", New JalroTec(Boolean.FalseString))
+        End If
+        If RuntimeOptions.CancellaChannelsTagNotInRecording Then
+            formUI.RemoteDeviceManager.SetGeneralSetting("RemoveDuplicateChannelsFromRecording", New JalroTec(Boolean.TrueString))
+        Else
+            formUI.RemoteDeviceManager.SetGeneralSetting("RemoveDuplicateChannelsFromRecording", New JalroTec(Boolean.FalseString))
+        End If
+        RuntimeOptions.ASYNC_ENA = AsyncCheck.Checked
+        If RuntimeOptions.ASYNC_ENA Then formUI.RemoteDeviceManager.SetGeneralSetting("Async", New JalroTec(Boolean.TrueString)) Else formUI.RemoteDeviceManager.SetGeneralSetting("Async", New JalroTec(Boolean.FalseString))
+
+        DisplaySettings.DisplayPreviewEnable = BoolToInt01(DisplayPreviewEnable.Checked)
+        formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DisplayPreviewImage", "Enabled", DisplaySettings.DisplayPreviewEnable, False, False)
+        AppData.DockedTabsEnabled = BoolToInt01(ActivateDockedTabs.Checked)
+        formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DockedTabs", "Enabled", AppData.DockedTabsEnabled, False, False)
+        DockManager.RefreshDockedTabs()
+        ' Settings inside an If block are saved, and their refresh routines called, only when the
+        ' value differs from AppData. The options outside such blocks are saved on every OK.
+        If AppData.EditorShowAllBP <> (BoolToInt01(showAllBpCheck.Checked)) Then
+            AppData.EditorShowAllBP = (BoolToInt01(showAllBpCheck.Checked))
+            formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "EditorShowAllBP", "Enabled", AppData.EditorShowAllBP, False, False)
+            formUI.RefreshBreakpoints()
+            EditorManager.RefreshShowAllBP()
+        End If
+
+        If AppData.EditorDynamicEditPoint <> (BoolToInt01(IlPuntoDiModificaSegueIlPuntoDiLavoro.Checked)) Then
+            AppData.EditorDynamicEditPoint = (BoolToInt01(IlPuntoDiModificaSegueIlPuntoDiLavoro.Checked))
+            formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "Editor_Dynamic_Edit_Point", "Enabled", AppData.EditorDynamicEditPoint, False, False)
+            EditorManager.RefreshDynamicEditPoint()
+        End If
+
+        If AppData.ConfirmChangesOnline <> (BoolToInt01(F8online.Checked)) Then
+            AppData.ConfirmChangesOnline = (BoolToInt01(F8online.Checked))
+            formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ConfirmCalibrationArrayChange_Online", "Enabled", AppData.ConfirmChangesOnline, False, False)
+            EditorManager.RefreshConfirmMode()
+            formUI.UpdateCalibrationConfirmMode()
+        End If
+        If AppData.ConfirmChangesOffline <> (BoolToInt01(F8offline.Checked)) Then
+            AppData.ConfirmChangesOffline = (BoolToInt01(F8offline.Checked))
+            formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ConfirmCalibrationArrayChange_Offline", "Enabled", AppData.ConfirmChangesOffline, False, False)
+            EditorManager.RefreshConfirmMode()
+            formUI.UpdateCalibrationConfirmMode()
+        End If
+        If AppData.ValueSliderEnabled <> (BoolToInt01(ValueSliderEnable.Checked)) Then
+            AppData.ValueSliderEnabled = (BoolToInt01(ValueSliderEnable.Checked))
+            formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ValueSlider", "Enabled", AppData.ValueSliderEnabled, False, False)
+        End If
+        If MaxModPerc.Value <> AppData.SliderValueMaxChangeStep Then
+            AppData.SliderValueMaxChangeStep = MaxModPerc.Value
+            formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "SliderValueMaxChangeStep", "Value", AppData.SliderValueMaxChangeStep, False, False)
+        End If
+        If AppData.ImmediateValueChanges <> (BoolToInt01(MOUSE_OR_SLIDER_DRIVEN_CHANGES_IN_THE_EDIT_BOX_ARE_IMMEDIATELY_APPLIED.Checked)) Then
+            AppData.ImmediateValueChanges = (BoolToInt01(MOUSE_OR_SLIDER_DRIVEN_CHANGES_IN_THE_EDIT_BOX_ARE_IMMEDIATELY_APPLIED.Checked))
+            formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "MouseOrSliderDrivenChangesToAValueInTheEditBoxAreAppliedImmediately", "Enabled", AppData.ImmediateValueChanges, False, False)
+        End If
+
+        AppData.QuickPropertyAccessEnabled = BoolToInt01(QuickPropertyAccess.Checked)
+        formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "QuickPropertyAccess", "Enabled", AppData.QuickPropertyAccessEnabled, False, False)
+        AppData.DefaultDatabaseSynchronizationMode = BoolToInt01(DefaultDbAlignment.Checked)
+        formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DefaultDatabaseSynchronizationMode", "Enabled", AppData.DefaultDatabaseSynchronizationMode, False, False)
+        ' Val gives 0 for text that is not a number. Empty or invalid text therefore falls back to
+        ' 150, as does anything above 500: "0" or "abc" saves 150, while "300" saves 300.
+        prevval = Val(DisplayPreviewImageMaxSize.Text)
+        If prevval <= 0 Or prevval > 500 Then
+            prevval = 150
+            DisplaySettings.DisplayPreviewImageMaxSize = CInt(prevval)
+        Else
+            DisplaySettings.DisplayPreviewImageMaxSize = CInt(prevval)
+        End If
+
+        ' Str(150) is " 150", and Trim stores "150".
+        formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DisplayPreviewImage", "MaxSize", Trim(Str(DisplaySettings.DisplayPreviewImageMaxSize)), False, False)
+        AppData.DisablePotAfterStore = BoolToInt01(PotOffAfterStore.Checked)
+        formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DisablePotAfterStore", "Enabled", AppData.DisablePotAfterStore, False, False)
+
+        AppData.SerialPortsEnable = EnableSerialPorts.Checked
+        If AppData.SerialPortsEnable Then
+            formUI.RemoteDeviceManager.SetGeneralSetting("SerialPortsEnable", New JalroTec(Boolean.TrueString))
+        Else
+            formUI.RemoteDeviceManager.SetGeneralSetting("SerialPortsEnable", New JalroTec(Boolean.FalseString))
+        End If
+
+        ' 1 stores TCP and 0 stores serial, the same mapping the load code uses to check the radio
+        ' buttons.
+        AppConfig.ExternalKnobsType = BoolToInt01(tcptype.Checked)
+
+        formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ExternalKnobs", "Type", AppConfig.ExternalKnobsType, False, False)
+
+
+        Try
+            ' CInt throws for numbers outside the Integer range, such as "99999999999", and the
+            ' port then falls back to 2020.
+            AppConfig.ExternalKnobsPort = CInt(Val(TCPPORT.Text))
+        Catch expE As Exception
+            SuperDebugPrint(expE.Message)
+            AppConfig.ExternalKnobsPort = 2020
+        End Try
+
+        ' Ports outside 1024–49151, the registered port range, also fall back to 2020. For
+        ' example, "80" or an empty box (Val 0) becomes 2020, and "5000" is kept.
+        If AppConfig.ExternalKnobsPort < 1024 Or AppConfig.ExternalKnobsPort > 49151 Then AppConfig.ExternalKnobsPort = 2020
+        formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ExternalKnobs", "Port", AppConfig.ExternalKnobsPort, False, False)
+
+        ' A new column count rebuilds, in every window, the controls that are CtrlAggiornabile
+        ' with tipo 6. Other controls are left as they are.
+        If AppData.PotSideGridColumns <> PotSideGridColumnCount.Value Then
+            AppData.PotSideGridColumns = PotSideGridColumnCount.Value
+            formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "Pot", "SideGridColumnCount", AppData.PotSideGridColumns, False, False)
+            'Rigeneriamo gli strumenti
+            For Each columns1 As Dictionary(Of Integer, TalvaLor.CtrlWinClass) In AppData.ControlsByWindow.Values
+                For Each ee5 As TalvaLor.CtrlWinClass In columns1.Values
+                    If ee5.CtrlAggiornabile = True Then
+                        If ee5.tipo = 6 Then
+                            AppData.DisplayWindows(ee5.windowindex).Create_Dinamic_Control(True, ee5, -1, False, True, True)
+                        End If
+                    End If
+                Next
+            Next
+        End If
+        ' Close comes last, after every value is saved and any control rebuild is done.
+        Me.Close()
+
+    End Sub
+
+    ''' <summary>
+    ''' Gestisce la procedura di cancellazione
+    ''' </summary>
+    ''' <remarks></remarks>
+    Public Sub Gestione_frmSetCom_CANCEL()
+        ' Port and baud indexes are written to AppData as soon as the user changes them.
+        ' Cancelling must restore them from the saved general settings. Other options are written
+        ' only on OK and need no rollback here.
+        Dim existcom As Integer
+        Dim existbaud As Integer
+        Dim asapexistcom As Integer
+        Dim asapexistbaud As Integer
+
+        ' TryParse leaves 0 when a setting is missing or not numeric, so a bad stored value
+        ' restores index 0.
+        Integer.TryParse(formUI.RemoteDeviceManager.GetGeneralSetting("SerialPortAddress", "0").settingValue, existcom)
+        Integer.TryParse(formUI.RemoteDeviceManager.GetGeneralSetting("SerialPortBaudRate", "0").settingValue, existbaud)
+        Integer.TryParse(formUI.RemoteDeviceManager.GetGeneralSetting("ASAPSerialPortAddress", "0").settingValue, asapexistcom)
+        Integer.TryParse(formUI.RemoteDeviceManager.GetGeneralSetting("ASAPSerialPortBaudRate", "0").settingValue, asapexistbaud)
+        'rollback dei radio button eventualmente utilizzati
+        AppData.ComPort = existcom
+        AppData.BaudRate = existbaud
+        AppData.AsapComPort = asapexistcom
+        AppData.AsapBaudRate = asapexistbaud
+        Me.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Gestisce il caricamento della form delle opzioni 
+    ''' </summary>
+    ''' <remarks></remarks>
+    Public Sub Gestione_frmSetCom_LOAD_FRMSETCOM()
+
+        'gestione disabilitazione seriali
+        Dim vall As Integer
+
+        ' The form is disabled while the controls are filled. Every change handler exits when
+        ' Me.Enabled is False, so setting Checked, SelectedIndex or SelectedItem here writes
+        ' nothing to AppData. Me.Enabled must be set back at the end, or no later user change is
+        ' recorded.
+        Me.Enabled = False
+
+        formUI.FindSerialPortsAvaliables(AppData.SerialPortsAvailable)
+
+        ' Flags that are not 0 or 1 are reset to 0 before being shown, so a corrupt value loads
+        ' unchecked and, for ExternalKnobsType, as serial. Values shown further down with "= 1"
+        ' are not reset here, and anything but 1 shows unchecked.
+        If AppData.LearnEnabled <> 0 And AppData.LearnEnabled <> 1 Then AppData.LearnEnabled = 0
+        If AppData.AuxiliaryFlag <> 0 And AppData.AuxiliaryFlag <> 1 Then AppData.AuxiliaryFlag = 0
+        If DisplaySettings.DisplayPreviewEnable <> 0 And DisplaySettings.DisplayPreviewEnable <> 1 Then DisplaySettings.DisplayPreviewEnable = 0
+        If AppData.DockedTabsEnabled <> 0 And AppData.DockedTabsEnabled <> 1 Then AppData.DockedTabsEnabled = 0
+        If AppData.DisablePotAfterStore <> 0 And AppData.DisablePotAfterStore <> 1 Then AppData.DisablePotAfterStore = 0
+        If AppConfig.ExternalKnobsType <> 0 And AppConfig.ExternalKnobsType <> 1 Then AppConfig.ExternalKnobsType = 0
+        If AppData.EditorShowAllBP <> 0 And AppData.EditorShowAllBP <> 1 Then AppData.EditorShowAllBP = 0
+
+        PotSideGridColumnCount.Value = AppData.PotSideGridColumns
+        learnEnable.Checked = (AppData.LearnEnabled <> 0)
+        ActivateDockedTabs.Checked = (AppData.DockedTabsEnabled <> 0)
+        ' The docked-tabs option can be changed only when EnableTab1000 returns 0.
+        ActivateDockedTabs.Enabled = (DisplaySettings.EnableTab1000() = 0)
+        ActivateDockedTabs.Visible = True
+        DisplayPreviewEnable.Checked = (DisplaySettings.DisplayPreviewEnable <> 0)
+        DisplayPreviewImageMaxSize.Text = Trim(Str(DisplaySettings.DisplayPreviewImageMaxSize))
+        PotOffAfterStore.Checked = (AppData.DisablePotAfterStore <> 0)
+        EnableSerialPorts.Checked = AppData.SerialPortsEnable
+        serialcomtype.Checked = (AppConfig.ExternalKnobsType = 0)
+        tcptype.Checked = (AppConfig.ExternalKnobsType = 1)
+
+        TCPPORT.Text = CStr(AppConfig.ExternalKnobsPort)
+        showAllBpCheck.Checked = (AppData.EditorShowAllBP = 1)
+        F8offline.Checked = (AppData.ConfirmChangesOffline = 1)
+        F8online.Checked = (AppData.ConfirmChangesOnline = 1)
+        MOUSE_OR_SLIDER_DRIVEN_CHANGES_IN_THE_EDIT_BOX_ARE_IMMEDIATELY_APPLIED.Checked = (AppData.ImmediateValueChanges = 1)
+        ValueSliderEnable.Checked = (AppData.ValueSliderEnabled = 1)
+
+        ' The step is clamped to 1–100, the MinValue and MaxValue of MaxModPerc, before being
+        ' assigned to it.
+        If AppData.SliderValueMaxChangeStep < 1 Then AppData.SliderValueMaxChangeStep = 1
+        If AppData.SliderValueMaxChangeStep > 100 Then AppData.SliderValueMaxChangeStep = 100
+        MaxModPerc.Value = AppData.SliderValueMaxChangeStep
+        AsyncCheck.Checked = RuntimeOptions.ASYNC_ENA
+        CustomLogSaveCheck.Checked = RuntimeOptions.LOG_SAVE_CUSTOM
+        RemoveDuplicateChannelsFromRecordingCheck.Checked = RuntimeOptions.CancellaChannelsTagNotInRecording
+        QuickPropertyAccess.Checked = (AppData.QuickPropertyAccessEnabled = 1)
+        DefaultDbAlignment.Checked = (AppData.DefaultDatabaseSynchronizationMode = 1)
+
+        ' AppData.ComPort holds the COM number minus one, and -1 means no port. For example, a
+        ' stored 2 gives vall 3 and the item "COM3". The bound check keeps vall inside
+        ' SerialPortsAvailable before it is indexed.
+        vall = AppData.ComPort + 1
+        If (vall > UBound(AppData.SerialPortsAvailable)) Then
+            ListaCOM_AMC.SelectedIndex = 0
+            AppData.ComPort = -1
+        Else
+
+            ' A port not marked available is shown as the " -" entry at index 0, and the stored
+            ' port is reset to -1. The same happens after the loop when no list item matches.
+            If AppData.SerialPortsAvailable(vall) = False Then
+                ListaCOM_AMC.SelectedIndex = 0
+                AppData.ComPort = -1
+            Else
+                Dim ESITO_a9e8aa As Boolean
+                ESITO_a9e8aa = False
+                For Each qqe In ListaCOM_AMC.Items
+                    ' Str puts a leading space before a positive number, so Trim is needed. Str(3)
+                    ' is " 3", and the compare is against "COM3".
+                    If qqe.ToString = "COM" & Trim(Str(vall)) Then
+                        ListaCOM_AMC.SelectedItem = qqe
+                        ESITO_a9e8aa = True
+                        Exit For
+                    End If
+                Next
+                If ESITO_a9e8aa = False Then
+                    ListaCOM_AMC.SelectedIndex = 0
+                    AppData.ComPort = -1
+                End If
+            End If
+        End If
+
+        Select Case AppData.BaudRate
+            Case 0
+                BaudRate_0.Checked = True
+            Case 1
+                BaudRate_1.Checked = True
+        End Select
+
+        '--- seriali per asap ---
+
+        vall = AppData.AsapComPort + 1
+        If (vall > UBound(AppData.SerialPortsAvailable)) Then
+            ListaCOM_ASAP.SelectedIndex = 0
+            AppData.AsapComPort = -1
+        Else
+            If AppData.SerialPortsAvailable(vall) = False Then
+                ListaCOM_ASAP.SelectedIndex = 0
+                AppData.AsapComPort = -1
+            Else
+                Dim ESITO1_a9e8aa As Boolean
+                ESITO1_a9e8aa = False
+                For Each qqe In ListaCOM_ASAP.Items
+                    If qqe.ToString = "COM" & Trim(Str(vall)) Then
+                        ListaCOM_ASAP.SelectedItem = qqe
+                        ESITO1_a9e8aa = True
+                        Exit For
+                    End If
+                Next
+                If ESITO1_a9e8aa = False Then
+                    ListaCOM_ASAP.SelectedIndex = 0
+                    AppData.AsapComPort = -1
+                End If
+            End If
+        End If
+
+        Select Case AppData.AsapBaudRate
+            Case 0
+                BaudRateASAP_0.Checked = True
+            Case 1
+                BaudRateASAP_1.Checked = True
+            Case 2
+                BaudRateASAP_2.Checked = True
+            Case 3
+                BaudRateASAP_3.Checked = True
+            Case 4
+                BaudRateASAP_4.Checked = True
+            Case 5
+                BaudRateASAP_5.Checked = True
+        End Select
+
+        Verifica_abilitazioni_porte_seriali()
+        ' Enabling or disabling the serial controls runs after the selections are set, so disabled
+        ' lists still show the stored port.
+        AbilitaDisabilitaSeriali(AppData.SerialPortsEnable)
+        ' Re-enabling only after every control holds its loaded value is what lets the change
+        ' handlers start recording user input.
+        Me.Enabled = True
+    End Sub
+
+    ''' <summary>
+    ''' Funzione utilizzata per verificare quali porte seriali possono essere abilitate dopo che un utente ne ha scelta una, se una porta è idle sarà selezionabile e dunque abilitata
+    ''' </summary>
+    ''' <remarks></remarks>
+    Public Sub Verifica_abilitazioni_porte_seriali()
+
+    End Sub
+
+    'eventi generati dai possibili cambiamenti sulla GUI della form
+
+    Private Sub BaudRate_0_Click(sender As Object, e As EventArgs) Handles BaudRate_0.CheckedChanged
+        ' CheckedChanged also fires for the radio button losing its check, and these handlers do
+        ' not test Checked. The stored baud index is therefore the one from whichever event runs
+        ' last.
+        If Not Me.Enabled Then Exit Sub
+        Gestione_frmSetCom_CHANGE_BAUD(0)
+    End Sub
+
+    Private Sub BaudRate_1_Click(sender As Object, e As EventArgs) Handles BaudRate_1.CheckedChanged
+        If Not Me.Enabled Then Exit Sub
+        Gestione_frmSetCom_CHANGE_BAUD(1)
+    End Sub
+
+    Private Sub BaudRateASAP_0_Click(sender As Object, e As EventArgs) Handles BaudRateASAP_0.CheckedChanged
+        If Not Me.Enabled Then Exit Sub
+        Gestione_frmSetCom_CHANGE_BAUD_ASAP(0)
+    End Sub
+
+    Private Sub BaudRateASAP_1_Click(sender As Object, e As EventArgs) Handles BaudRateASAP_1.CheckedChanged
+        If Not Me.Enabled Then Exit Sub
+        Gestione_frmSetCom_CHANGE_BAUD_ASAP(1)
+    End Sub
+
+    Private Sub BaudRateASAP_2_Click(sender As Object, e As EventArgs) Handles BaudRateASAP_2.CheckedChanged
+        If Not Me.Enabled Then Exit Sub
+        Gestione_frmSetCom_CHANGE_BAUD_ASAP(2)
+    End Sub
+
+    Private Sub BaudRateASAP_3_Click(sender As Object, e As EventArgs) Handles BaudRateASAP_3.CheckedChanged
+        If Not Me.Enabled Then Exit Sub
+        Gestione_frmSetCom_CHANGE_BAUD_ASAP(3)
+    End Sub
+
+    Private Sub BaudRateASAP_4_Click(sender As Object, e As EventArgs) Handles BaudRateASAP_4.CheckedChanged
+        If Not Me.Enabled Then Exit Sub
+        Gestione_frmSetCom_CHANGE_BAUD_ASAP(4)
+    End Sub
+
+    Private Sub BaudRateASAP_5_Click(sender As Object, e As EventArgs) Handles BaudRateASAP_5.CheckedChanged
+        If Not Me.Enabled Then Exit Sub
+        Gestione_frmSetCom_CHANGE_BAUD_ASAP(5)
+    End Sub
+
+    Private Sub ButtonOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonOk.Click
+        Gestione_frmSetCom_EXIT()
+    End Sub
+
+    Private Sub ButtonCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonCancel.Click
+        Gestione_frmSetCom_CANCEL()
+    End Sub
+
+    Private Sub ListaCOM_AMC_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ListaCOM_AMC.SelectedIndexChanged
+        If Not Me.Enabled Then Exit Sub
+        Dim mystring As String
+        Dim segmento1 As Integer
+        Dim int1, int2 As Integer
+        mystring = ""
+        ' Appending "@" gives the number after "COM" a closing delimiter: "COM3" becomes "COM3@"
+        ' and 3 is read. mystring starts empty, so when nothing is extracted, Val gives 0 and the
+        ' stored index becomes -1.
+        EstrapolaStringaFraDelimitatori(1, ListaCOM_AMC.SelectedItem.ToString & "@", "COM", "@", mystring, int1, int2, False)
+        segmento1 = CInt(Val(mystring))
+        ' Subtracting one keeps the same convention as the load code, so COM3 is stored as 2.
+        Gestione_frmSetCom_CHANGE_COM(segmento1 - 1)
+    End Sub
+
+    Private Sub ListaCOM_ASAP_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ListaCOM_ASAP.SelectedIndexChanged
+        If Not Me.Enabled Then Exit Sub
+        Dim mystring As String
+        Dim segmento1 As Integer
+        Dim int1, int2 As Integer
+        mystring = ""
+        ' Same extraction as for the other list: "COM5" is stored as AsapComPort 4.
+        EstrapolaStringaFraDelimitatori(1, ListaCOM_ASAP.SelectedItem.ToString & "@", "COM", "@", mystring, int1, int2, False)
+        segmento1 = CInt(Val(mystring))
+        Gestione_frmSetCom_CHANGE_COM_ASAP(segmento1 - 1)
+    End Sub
+
+    Private Sub EnableSerialPorts_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EnableSerialPorts.CheckedChanged
+        If Not Me.Enabled Then Exit Sub
+        AbilitaDisabilitaSeriali(EnableSerialPorts.Checked)
+    End Sub
+
+    ''' <summary>
+    ''' Gestione temporale della chiusura del form 
+    ''' </summary>
+    ''' <remarks></remarks>
+    Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
+        ' Close and shutdown requests are polled every 500 ms. The cancel path is used so the port
+        ' values changed in this dialog are put back before closing.
+        If (AppData.ClosingRequested = True Or AppData.ShutdownRequested = True) Then
+            Gestione_frmSetCom_CANCEL()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' checkbox cambiato 
+    ''' </summary>
+    ''' <param name="sender"></param>
+    ''' <param name="e"></param>
+    ''' <remarks></remarks>
+    Private Sub showAllBpCheck_CheckedChanged(sender As Object, e As EventArgs) Handles showAllBpCheck.CheckedChanged
+    End Sub
+
+    Private Sub QuickPropertyAccess_CheckedChanged(sender As Object, e As EventArgs) Handles QuickPropertyAccess.CheckedChanged
+    End Sub
+
+    Private Sub AsyncCheck_CheckedChanged(sender As Object, e As EventArgs) Handles AsyncCheck.CheckedChanged
+    End Sub
+
+    Private Sub mainPage_Click(sender As Object, e As EventArgs) Handles mainPage.Click
+    End Sub
+
+    Private Sub CommandButton_Click(sender As Object, e As EventArgs)
+    End Sub
+
+    Private Sub DisplayPreviewEnable_CheckedChanged(sender As Object, e As EventArgs) Handles DisplayPreviewEnable.CheckedChanged
+    End Sub
+
+    Private Sub ActivateDockedTabs_CheckedChanged(sender As Object, e As EventArgs) Handles ActivateDockedTabs.CheckedChanged
+    End Sub
+
+    Private Sub QuickPropertyAccess_CheckedChanged_1(sender As Object, e As EventArgs)
+    End Sub
+
+    Private Sub PotSideGridColumnCount_ValueChanged(sender As Object, e As EventArgs) Handles PotSideGridColumnCount.ValueChanged
+    End Sub
+
+    Private Sub IlPuntoDiModificaSegueIlPuntoDiLavoro_CheckedChanged(sender As Object, e As EventArgs) Handles IlPuntoDiModificaSegueIlPuntoDiLavoro.CheckedChanged
+    End Sub
+
+    Private Sub F8online_CheckedChanged(sender As Object, e As EventArgs) Handles F8online.CheckedChanged
+    End Sub
+
+    Private Sub ValueSliderEnable_CheckedChanged(sender As Object, e As EventArgs) Handles ValueSliderEnable.CheckedChanged
+
+    End Sub
+
+    Private Sub MaxModPerc_ValueChanged(sender As Object, e As EventArgs)
+
+    End Sub
+
+    Private Sub MOUSE_OR_SLIDER_DRIVEN_CHANGES_IN_THE_EDIT_BOX_ARE_IMMEDIATELY_APPLIED_CheckedChanged(sender As Object, e As EventArgs) Handles MOUSE_OR_SLIDER_DRIVEN_CHANGES_IN_THE_EDIT_BOX_ARE_IMMEDIATELY_APPLIED.CheckedChanged
+
+    End Sub
+
+    Private Sub PanelloComandi_Paint(sender As Object, e As PaintEventArgs) Handles PanelloComandi.Paint
+
+    End Sub
+End Class
+End Namespace

@@ -1,0 +1,317 @@
+Imports TalvaLor
+
+Namespace VEAXKUri1SumupvQThgK
+Partial Friend Class DisplayWindow
+    Public WindowIndex As Short
+    Private _dragStartX, _dragStartY As Integer
+    Public IsFlagged As Boolean
+
+    ''' <summary>
+    ''' Each menu command string maps to one action, and an unrecognised string does nothing. The
+    ''' insert commands place the new item at the stored drag start point.
+    ''' </summary>
+    Public Sub HandlePopupCommand(ByVal command As String)
+        Select Case command
+            Case "WINEDITOR_POPUP_TEXT" : RebuildControls(enumDisplayObjectType.TIPO_TESTO, _dragStartX, _dragStartY)
+            Case "WINEDITOR_POPUP_MEASURE" : RebuildControls(enumDisplayObjectType.TIPO_MISURE, _dragStartX, _dragStartY)
+            Case "WINEDITOR_POPUP_LED" : RebuildControls(enumDisplayObjectType.TIPO_LED_DI_STATO, _dragStartX, _dragStartY)
+            Case "WINEDITOR_POPUP_GAUGE" : RebuildControls(enumDisplayObjectType.TIPO_GAUGE, _dragStartX, _dragStartY)
+            Case "WINEDITOR_POPUP_POT" : RebuildControls(enumDisplayObjectType.TIPO_CONTROLLO, _dragStartX, _dragStartY)
+            Case "WINEDITOR_POPUP_MEMORYADDRESS" : RebuildControls(enumDisplayObjectType.TIPO_INDIRIZZO_MEMORIA, _dragStartX, _dragStartY)
+            Case "WINEDITOR_POPUP_MEMORYDUMP" : RebuildControls(enumDisplayObjectType.TIPO_MEMORY_DUMP, _dragStartX, _dragStartY)
+            Case "WINEDITOR_POPUP_CALIBRATIONVALUE" : RebuildControls(enumDisplayObjectType.TIPO_CALIBRATION_VALUE, _dragStartX, _dragStartY)
+
+            Case "WINEDITOR_POPUP_CALIBRATIONCURVE" : RebuildControls(enumDisplayObjectType.TIPO_CALIBRATION_CURVE, _dragStartX, _dragStartY)
+
+            Case "WINEDITOR_POPUP_CALIBRATIONMAP" : RebuildControls(enumDisplayObjectType.TIPO_CALIBRATION_MAP, _dragStartX, _dragStartY)
+
+            Case "WINEDITOR_POPUP_PROPERTIES"
+                ' Properties are only shown in edit mode, so edit mode is switched on first if it
+                ' is off. It is never switched off here.
+                If W7kHE9rWcbWLx9JQ3mTM.DisplayStore.FormStates(WindowIndex).Modifica_Abilitata = False Then ToggleEditMode()
+
+                RefreshSelection(2, False)
+
+            Case "WINEDITOR_POPUP_RGBCOLOR"
+                EditRgbColor()
+
+            Case "WINEDITOR_POPUP_SELECTALL"
+                For Each item As CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.DisplayStore.ControlCache(WindowIndex).Values
+                    item.Selected = True
+                Next
+                RefreshSelection(3, False)
+
+
+            Case "WINEDITOR_POPUP_SELECTBYFACTORYNAME"
+                Dim referenceName As String = ""
+                ' Both the reference name and each item's name follow the same rule. Memory
+                ' address and dump items use the text in parentheses in their title. If there is
+                ' none, they use the whole title when it starts with "0x" in any case. Otherwise
+                ' the name stays empty. All other items use the variable's factory name.
+                Select Case qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl.tipo
+
+                    Case enumDisplayObjectType.TIPO_INDIRIZZO_MEMORIA, enumDisplayObjectType.TIPO_MEMORY_DUMP
+                        referenceName = App.DeviceStatus.CalibrationTools.ExtractParenthesizedText(qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl.CustomTitle)
+                        If referenceName = "" Then
+                            If UCase(qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl.CustomTitle).StartsWith("0X") Then
+                                referenceName = qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl.CustomTitle
+                            End If
+                        End If
+                    Case Else
+                        referenceName = qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
+                End Select
+                For Each item As CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.DisplayStore.ControlCache(WindowIndex).Values
+                    Dim itemName As String = ""
+                    Select Case item.tipo
+
+                        Case enumDisplayObjectType.TIPO_INDIRIZZO_MEMORIA, enumDisplayObjectType.TIPO_MEMORY_DUMP
+                            itemName = App.DeviceStatus.CalibrationTools.ExtractParenthesizedText(item.CustomTitle)
+                            If itemName = "" Then
+                                If UCase(item.CustomTitle).StartsWith("0X") Then
+                                    itemName = item.CustomTitle
+                                End If
+                            End If
+                        Case Else
+                            itemName = item.VarAddressAndSize.VarSource.FactoryName
+                    End Select
+                    ' A match needs the same DbMisCompleto, compared ignoring case, and an exactly
+                    ' equal name. Two memory items whose names both came out empty therefore match
+                    ' each other.
+                    If item.DbMisCompleto_get().ToUpper = qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl.DbMisCompleto_get.ToUpper And itemName = referenceName Then
+                        item.Selected = True
+                    End If
+                Next
+
+                RefreshSelection(3, False)
+
+
+            Case "WINEDITOR_POPUP_SELECTEXTERNALOBJECTSANDMOVE"
+                UpdateOutsideControls(False, False)
+                BeginMoveSelection()
+
+            Case "WINEDITOR_POPUP_SELECTHIDDENOBJECTSANDMOVE"
+                UpdateStackedControls(False)
+                BeginMoveSelection()
+
+
+            Case "WINEDITOR_POPUP_RESIZEWINDOW"
+                FitChildFormToControls()
+
+
+            ' Delete goes through ArrangeCalibrationItems. That routine also adds every curve and
+            ' map item to the selection before removing.
+            Case "WINEDITOR_POPUP_DELETE"
+                ArrangeCalibrationItems()
+
+            Case "WINEDITOR_POPUP_COPY"
+                CopySelectedControls()
+
+            Case "WINEDITOR_POPUP_MOVE"
+                BeginMoveSelection()
+
+            Case "WINEDITOR_POPUP_ALIGN_SELECTION"
+                ArrangeControls()
+
+            Case "WINEDITOR_POPUP_ALIGNX"
+                ActivateControlMode()
+
+            Case "WINEDITOR_POPUP_ALIGNY"
+                ActivateMoveMode()
+
+            Case "WINEDITOR_POPUP_REDIM"
+                ResizeSelectedControls()
+
+            Case "WINEDITOR_POPUP_SIZERESET"
+                ResetSelectedControls()
+
+            Case "WINEDITOR_POPUP_RESET_PROPERTIES"
+                ApplyChangesToSelection(True, True)
+
+            Case "WINEDITOR_POPUP_SAMPLINGHANDLING"
+                ShowSamplingHandling()
+
+            Case "WINEDITOR_POPUP_SAMPLINGVALUELIST"
+                ShowSamplingValueList()
+
+            Case "WINEDITOR_POPUP_UNDO"
+                ReloadAndFocus()
+
+            Case "WINEDITOR_POPUP_REDO"
+                RedoAndFocus()
+
+            Case "WINEDITOR_POPUP_ENABLE"
+                ToggleEditMode()
+            Case "WINEDITOR_POPUP_SEND_TO_CHART"
+                ChartPane.RefreshModeDisplay(True, W7kHE9rWcbWLx9JQ3mTM.DisplayStore.FormStates(WindowIndex).Multiple_Track)
+
+
+            Case "WINEDITOR_POPUP_LOGENABLE"
+                UpdateStatusStrip()
+
+            Case "WINEDITOR_POPUP_INFO"
+                App.DeviceStatus.CalibrationTools.BuildReportLines(WindowIndex)
+                ' The earlier modal flag is restored rather than cleared, so a dialog opened while
+                ' another is modal leaves the flag set.
+                Dim previousModal As Boolean = AppContext.AppContext.IsModalOpen
+                AppContext.AppContext.IsModalOpen = True
+                My.Forms.frmInfoECU.ShowDialog(My.Forms.frmMDI)
+                AppContext.AppContext.IsModalOpen = previousModal
+
+            Case "WINEDITOR_POPUP_CONTAINER_PROPERTIES"
+                Dim previousModal As Boolean = AppContext.AppContext.IsModalOpen
+                AppContext.AppContext.IsModalOpen = True
+                With New MelriZa.frmWprop
+                    .windowindex = WindowIndex
+                    .ShowDialog(My.Forms.frmMDI)
+                End With
+                AppContext.AppContext.IsModalOpen = previousModal
+
+            Case "WINEDITOR_POPUP_SORT"
+                ' Sorting needs at least two updatable items. The order is renumbered before the
+                ' dialog opens so the dialog sees consecutive positions.
+                If App.DeviceStatus.CalibrationTools.CountActiveUpdatableControls(WindowIndex) >= 2 Then
+                    App.DeviceStatus.CalibrationTools.RenumberControlsOrder(WindowIndex)
+                    Dim previousModal As Boolean = AppContext.AppContext.IsModalOpen
+                    AppContext.AppContext.IsModalOpen = True
+                    My.Forms.frmChannelSort.ShowDialog(My.Forms.frmMDI)
+                    AppContext.AppContext.IsModalOpen = previousModal
+
+                    ' The layout and selection are only redrawn when ResolveKind reports success.
+                    If ResolveKind() Then
+                        RefreshLayout(False, False)
+                        RefreshSelection(3, False)
+                    End If
+                    ' The strip chart is re-entered so its tracks follow the new order.
+                    If W7kHE9rWcbWLx9JQ3mTM.DisplayStore.FormStates(WindowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then ChartPane.EnterDisplayMode(False, W7kHE9rWcbWLx9JQ3mTM.DisplayStore.FormStates(WindowIndex).Multiple_Track)
+                    If W7kHE9rWcbWLx9JQ3mTM.DisplayStore.FormStates(WindowIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(W7kHE9rWcbWLx9JQ3mTM.DisplayStore.ItemControllers(WindowIndex).IsFlagged)
+                End If
+
+            Case "WINEDITOR_POPUP_SAVE"
+                App.DeviceStatus.CalibrationTools.OpenOrSaveDatabase(WindowIndex, False, False)
+
+            Case "WINEDITOR_POPUP_SAVE_AS"
+                App.DeviceStatus.CalibrationTools.OpenOrSaveDatabase(WindowIndex, False, True)
+
+            Case "WINEDITOR_POPUP_SAVE_AND_FREEZE"
+                App.DeviceStatus.CalibrationTools.OpenOrSaveDatabase(WindowIndex, True, False)
+
+
+            Case "WINEDITOR_POPUP_EXIT"
+                CloseWindow()
+
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' Selects every calibration curve and map on top of the current selection, then removes the
+    ''' whole selection. In calibration mode the remaining items are then restacked in one column.
+    ''' </summary>
+    Public Sub ArrangeCalibrationItems()
+        For Each item As CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.DisplayStore.ControlCache(WindowIndex).Values
+            Select Case item.tipo
+                Case enumDisplayObjectType.TIPO_CALIBRATION_CURVE, enumDisplayObjectType.TIPO_CALIBRATION_MAP
+                    item.Selected = True
+            End Select
+        Next
+        ' When nothing is selected, nothing is removed, but the log state and selection refresh
+        ' below still run.
+        If Not HasSelection() Then
+        Else
+            RemoveSelectedControls()
+            App.DeviceStatus.CalibrationTools.UpdateCommunicationEnabled(WindowIndex)
+            App.KnobControl.KnobController.HandleKnobLinkState()
+            UpdateStatusItems()
+            App.DeviceStatus.CalibrationTools.SelectLearnDatabase()
+            App.DeviceStatus.CalibrationTools.UpdateLearnCheckbox()
+            App.DeviceStatus.CalibrationTools.UpdateSamplingCheckbox()
+            App.DeviceStatus.CalibrationTools.UpdateEngineCheckbox()
+            Modified(True)
+            If W7kHE9rWcbWLx9JQ3mTM.DisplayStore.FormStates(WindowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+                Dim posY As Integer = 0
+                Dim column As Integer = 0
+                Dim startY As Integer = posY
+                Dim maxWidth As Integer = 0
+                For Each item As CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.DisplayStore.ControlCache(WindowIndex).Values
+                    ' The column is always 0 here, so every item goes to x = 0.
+                    If item.posx <> column * AppContext.AppContext.GridStep Then item.posx = column * AppContext.AppContext.GridStep
+                    If item.posy <> posY * AppContext.AppContext.GridStep Then item.posy = posY * AppContext.AppContext.GridStep
+                    ' The item is updated before it is looked up, so the height read below
+                    ' reflects its new position.
+                    UpdateControl(True, item, -1, False, True, True)
+                    ' If the lookup fails, this placeholder's empty size is used. The step then
+                    ' advances by only the one-unit gap before snapping.
+                    Dim foundControl As New System.Windows.Forms.Control
+                    Dim found As Boolean
+                    TryGetControl(item.MyKeyInCollection, found, foundControl)
+                    If foundControl.Width > maxWidth Then maxWidth = foundControl.Width
+                    ' Each item starts below the previous one's height plus one. That running
+                    ' value is then snapped before it sets the next item's position.
+                    posY = posY + foundControl.Height + 1
+                    posY = App.DeviceStatus.CalibrationTools.SnapToNearestEightValue(posY)
+                Next
+            End If
+        End If
+        ' The log state is refreshed after any change to the item set.
+        If W7kHE9rWcbWLx9JQ3mTM.DisplayStore.FormStates(WindowIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(W7kHE9rWcbWLx9JQ3mTM.DisplayStore.ItemControllers(WindowIndex).IsFlagged)
+        RefreshSelection(3, False)
+    End Sub
+
+
+    ''' <summary>
+    ''' After redo, the log state is refreshed and focus returns to the content panel.
+    ''' </summary>
+    Public Sub RedoAndFocus()
+        Redo()
+        If W7kHE9rWcbWLx9JQ3mTM.DisplayStore.FormStates(WindowIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(W7kHE9rWcbWLx9JQ3mTM.DisplayStore.ItemControllers(WindowIndex).IsFlagged)
+        ContentPanel.Focus()
+    End Sub
+
+    ''' <summary>
+    ''' Undo mirrors redo: log refresh, then focus back on the content panel.
+    ''' </summary>
+    Public Sub ReloadAndFocus()
+        Undo()
+        If W7kHE9rWcbWLx9JQ3mTM.DisplayStore.FormStates(WindowIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(W7kHE9rWcbWLx9JQ3mTM.DisplayStore.ItemControllers(WindowIndex).IsFlagged)
+
+        ContentPanel.Focus()
+
+
+    End Sub
+
+    Public Function HasItems() As Boolean
+        Return W7kHE9rWcbWLx9JQ3mTM.DisplayStore.ControlCache(WindowIndex).Values.Count > 0
+    End Function
+
+    ''' <summary>
+    ''' Text items never count. Other items count only with a non-empty DbMisCompleto.
+    ''' </summary>
+    Public Function HasNamedItems() As Boolean
+        For Each item As CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.DisplayStore.ControlCache(WindowIndex).Values
+            If item.tipo <> enumDisplayObjectType.TIPO_TESTO AndAlso item.DbMisCompleto_get <> "" Then Return True
+        Next
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Only selected items are checked. It returns False when nothing is selected.
+    ''' </summary>
+    Public Function IsAnySelectedOfType(ByVal tipo As Integer) As Boolean
+        For Each item As CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.DisplayStore.ControlCache(WindowIndex).Values
+            If item.Selected Then
+                If item.tipo = tipo Then Return True
+            End If
+        Next
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Only the success flag is returned. The colour read is discarded.
+    ''' </summary>
+    Function ChooseColor() As Boolean
+        Dim Foreground As Color
+        Return TryReadSelectedColor(Foreground)
+    End Function
+
+
+End Class
+End Namespace

@@ -1,0 +1,397 @@
+Imports System.Xml
+Imports Nevron.Chart.WinForm.Controls
+Imports System.Runtime.InteropServices
+Imports MelriZa
+Imports TalvaLor
+Imports qIvtJsrW8v5l3pMirm7C.FormController
+
+Namespace W7kHE9rWcbWLx9JQ3mTM
+Partial Friend Module MelriZaCommonModule
+
+    Public ZoomFactor As Single = 1
+    Public SaveRequested As Boolean = False
+    Public IsRunning As Boolean = False
+    Public ActiveTabIndex As Integer
+    Public AutoScroll As Boolean
+    Public LastErrorCode As Integer
+
+    ''' <summary>
+    ''' A new ColumnDefinition has Nothing strings and zero numbers. Reset sets empty strings and -1
+    ''' for Position and Alignment, a value the zero default cannot be mistaken for.
+    ''' </summary>
+    Public Structure ColumnDefinition
+        Public Name As String
+        Public Position As Integer
+        Public Offset As Integer
+        Public Alignment As Integer
+        Public Label As String
+        Public Tooltip As String
+
+        Public Sub Reset()
+            Name = ""
+            Position = -1
+            Offset = 0
+            Alignment = -1
+            Label = ""
+            Tooltip = ""
+        End Sub
+    End Structure
+
+    Public Structure StateHolder
+        Public State As ShapeType
+    End Structure
+
+    Public IsCalibrating As Boolean
+    Public DisplayMode As Integer = 3
+    Public CurrentLanguage As String
+    Public RetryCount As Integer
+    Public IsFormPending As Boolean
+    Public IsPositioning As Boolean
+    Public SelectedDisplayIndex As Integer
+    Public SelectedDisplayName As String
+
+    'in box testo
+    Public Declare Function HideCaret Lib "user32.dll" (ByVal p0 As Integer) As Integer
+
+    'in box testo
+    Public Declare Function ShowCaret Lib "user32.dll" (ByVal p0 As Integer) As Integer
+    ''' <summary>
+    ''' Stays False until HideForm first hides an open panel. Until then, ShowForm leaves the
+    ''' panel's placement to Windows Forms, and SavedFormLocation and SavedFormSize stay at zero.
+    ''' </summary>
+    Public HasSavedLocation As Boolean = False
+
+    Public SavedFormLocation As Point
+    Public SavedFormSize As Size
+
+    Public ConfigFilePath As String
+    Public DataFolder As String
+    Public LogFilePath As String
+    Public PageWidth As Integer
+    Public PageHeight As Integer
+    Public MarginLeft As Integer
+    Public MarginTop As Integer
+    Public ShowRulers As Boolean
+    Public TotalBytes As Long
+    Public MarginRight As Integer
+    Public MarginBottom As Integer
+    Public CellPadding As Integer
+    Public CellSpacing As Integer
+    Public CurrentConfig As ConfigurationRecord
+
+    'in xml file
+    Public ColumnDefinitions() As ColumnDefinition
+
+
+    Public IsDefaultLayout As Boolean
+
+    Public LayoutNames() As String
+
+    ''' <summary>
+    ''' Starts as an empty list, while CurrentTabContainer is Nothing until assigned.
+    ''' </summary>
+    Public TabContainers As New List(Of UserControlTabContainer)
+    Public CurrentTabContainer As UserControlTabContainer
+
+    Public ScreenContents() As ScreenContent
+    ''' <summary>
+    ''' CanShowForm and ShowForm index ItemControllers and FormStates with the same display index,
+    ''' so the two arrays must stay aligned. Both are Nothing until assigned.
+    ''' </summary>
+    Public ItemControllers() As VEAXKUri1SumupvQThgK.DisplayController
+
+    Public CurrentIndex As Integer
+    Public OffsetX As Integer
+    Public OffsetY As Integer
+    Public ZoneCount As Integer
+    Public MaxItems As Integer
+    Public MinItems As Integer
+    Public PreviousIndex As Integer
+    Public NextIndex As Integer
+    Public TimerIntervalMs As Integer
+    Public RetryLimit As Integer
+
+    Public RecentFiles As New List(Of String)
+    Public StateInfo As DisplayStateInfo
+    ''' <summary>
+    ''' Declared without New, unlike RecentFiles, so it is Nothing until assigned.
+    ''' </summary>
+    Public ExcludedNames As List(Of String)
+
+    Public PrintCopies As Integer
+    Public PrintQuality As Integer
+    Public PrintMarginLeft As Integer
+    Public PrintMarginTop As Integer
+    Public BorderWidth As Integer
+    Public HeaderHeight As Integer
+    Public FooterHeight As Integer
+
+    Public BackgroundColor As Color
+    Public ForegroundColor As Color
+    Public BorderColor As Color
+    Public HighlightColor As Color
+    Public SelectionColor As Color
+    Public GridColor As Color
+    Public AlarmColor As Color
+    Public TextColor As Color
+
+    Public AllowEdit As Boolean
+    Public StartTicks As Long
+    Public StopTicks As Long
+
+    Public FormStates() As DisplayFormStateClass
+    Public ScaleFactor As Double
+    Public ItemFlags() As Boolean
+
+    ''' <summary>
+    ''' Size and checksum are unsigned 32-bit values, so a file size must be under 4 GiB to fit.
+    ''' </summary>
+    Public Structure FileCheckRecord
+
+        Public FileName As String
+        Public FileSize As UInt32
+        Public FileChecksum As UInt32
+
+    End Structure
+
+
+    Public FileChecks() As FileCheckRecord
+
+
+    Public LastTicks As Long
+    Public CreatedTicks As Long
+    Public ElapsedTicks As Long
+    Public TimeoutTicks As Long
+
+
+    Public DefaultFont As Font
+
+
+    Public ShowTitleBar As Boolean
+    Public TitleBarHeight As Integer
+
+    Public MemoryLimit As Long
+
+    Public IsPrinting As Boolean
+
+    Public IsAutoSaving As Boolean
+
+    Public UserName As String
+
+
+    Public IsAdmin As Boolean
+    Public IsReadOnly As Boolean
+
+    Public LeftBound As Integer
+    Public TopBound As Integer
+    Public IsBoundSet As Boolean
+    Public ValidationPassed As Boolean
+    Public CalibrationData As GallaNor.EvneZa.PassaggioDatiEditazioneCalibrazione
+    Public IsCalibrationOpen As Boolean
+    Public ShowGridLines As Boolean
+    Public IsConnected As Boolean
+    Public DeviceCode As Int16
+    Public IsScanning As Boolean
+    Public IsLoaded As Boolean
+    Public IsUpdating As Boolean = False
+    Public IsRefreshing As Boolean = False
+    Public IsSaved As Boolean = False
+    Public SelectedRow As Integer
+
+    Public IsChanged As Boolean
+    Public SelectedColumn As Integer
+    Public HasFocus As Boolean
+    Public FocusedIndex As Integer
+
+    Public IsCollapsed As Boolean
+    Public ZoomLevel As Integer
+
+    Public IsHighlighted As Boolean
+    Public HistoryIndex As Integer
+    Public IsSelectedAll As Boolean
+    Public IsLocked2 As Boolean
+    Public IsHidden As Boolean
+
+    Public IsTimerRunning As Boolean
+    Public IsProcessing As Boolean
+    Public StatusCode As Int16
+    Public ProgressValue As Integer
+    Public IsPaused As Boolean
+    Public IsExporting As Boolean
+    Public IsImporting As Boolean
+    Public IsPrintPreview As Boolean
+    Public IsGridVisible As Boolean
+    Public ThresholdLevel As Int16
+
+    Public OperatorName As String
+    Public ServerAddress As String
+    Public DatabaseName As String
+    Public ProfileName As String
+    Public TitleText As String
+    Public FooterText As String
+
+    ''' <summary>
+    ''' Two levels of integer keys lead to a CtrlWinClass. An inner dictionary has to be created and
+    ''' added before controls can be stored under its outer key.
+    ''' </summary>
+    Public ControlCache As New Dictionary(Of Integer, Dictionary(Of Integer, CtrlWinClass))
+
+    ''' <summary>
+    ''' These user32 functions set, remove and read the reason text Windows shows while a window
+    ''' blocks shutdown. A reason stays registered until it is destroyed for that window or the
+    ''' window itself is destroyed.
+    ''' </summary>
+    Public Declare Function ShutdownBlockReasonCreate Lib "user32.dll" (ByVal p0 As Long, ByVal p1 As Long) As Long
+
+    Public Declare Function ShutdownBlockReasonDestroy Lib "user32.dll" (ByVal p0 As Long) As Long
+
+    Public Declare Function ShutdownBlockReasonQuery Lib "user32" (ByVal p0 As Long, ByRef p1 As Long, ByRef p2 As Integer) As Long
+
+
+    ''' <summary>
+    ''' Each successful LoadLibraryA call raises the module's reference count, so the module unloads
+    ''' only after a matching FreeLibrary with the returned handle. The A variant takes an ANSI
+    ''' path.
+    ''' </summary>
+    Public Declare Function LoadLibraryA Lib "kernel32" (ByVal p0 As String) As IntPtr
+
+    Public Declare Function FreeLibrary Lib "kernel32" (ByVal p0 As IntPtr) As Boolean
+
+    ''' <summary>
+    ''' GetSysColor returns a COLORREF with red in the low byte, which is not the byte order of
+    ''' Color.ToArgb. ColorTranslator.FromWin32 converts between the two.
+    ''' </summary>
+    Public Declare Function GetSysColor Lib "user32" (ByVal p0 As Integer) As Integer
+
+    Public Class PixelMarker
+        Public X As Integer
+        Public Y As Integer
+        Public MarkerPen As Pen
+        Public Brush As Brush
+
+        ''' <summary>
+        ''' GDI+ outlines width plus one by height plus one pixels, so a 1 by 1 rectangle drawn with
+        ''' a one-pixel pen marks a 2 by 2 pixel block at X, Y.
+        ''' </summary>
+        Public Sub DrawMarker(ByVal gr_in As Graphics, Optional ByVal Stampa As Boolean = False)
+            Dim x As Integer = Me.X
+            Dim y As Integer = Me.Y
+            gr_in.DrawRectangle(MarkerPen, Me.X, Me.Y, 1, 1)
+
+        End Sub
+
+    End Class
+
+    Public Class FramedRectangle
+
+        Public PosX As Integer
+        Public PosY As Integer
+        Public Width As Integer
+        Public Height As Integer
+        Public IsVisible As Boolean = False
+        Public BorderPen As Pen
+        Public FillBrush As Brush
+
+        ''' <summary>
+        ''' Nothing is drawn when IsVisible is False or the rectangle lies entirely left of or above
+        ''' zero. Example: PosX -30 with Width 20 gives -10 and exits, while PosX -30 with Width 30
+        ''' gives 0 and draws.
+        ''' </summary>
+        Public Sub Draw(ByVal gr_in As Graphics, Optional ByVal Stampa As Boolean = False)
+            Dim x As Integer
+            Dim y As Integer
+            Dim w As Integer
+            Dim h As Integer
+
+            If IsVisible Then
+
+                x = PosX
+                y = PosY
+                w = Width
+                h = Height
+
+                If x < 0 Then
+                    If x + w < 0 Then
+                        Exit Sub
+                    End If
+                    w = w + x
+                    x = 0
+                End If
+
+                If y < 0 Then
+                    If y + h < 0 Then
+                        Exit Sub
+                    End If
+                    h = h + y
+                    y = 0
+                End If
+
+                ' The fill is painted after the border, so it covers any part of the border that
+                ' falls inside the filled area.
+                gr_in.DrawRectangle(BorderPen, PosX, PosY, Width, Height)
+                gr_in.FillRectangle(FillBrush, PosX, PosY, Width, Height)
+
+            End If
+
+        End Sub
+
+    End Class
+
+
+    Public Structure NameValuePair
+
+        Public Key As String
+        Public Value As String
+        Public Description As String
+
+    End Structure
+
+    Public Structure ConfigurationRecord
+
+        Public Title As String
+        Public Number As Integer
+        Public Prefix As String
+        Public Suffix As String
+        Public NumberFormat As String
+        Public Unit As String
+        Public HeaderLabel As String
+        Public Rows As Integer
+        Public Columns As Integer
+        Public FontName As String
+        Public Spacing As Integer
+        Public IsBold As Boolean
+        Public IsItalic As Boolean
+        Public TextColor As String
+        Public ShowBorder As Boolean
+        Public ShowHeader As Boolean
+        Public ShowFooter As Boolean
+
+    End Structure
+
+    Public Structure ColumnSetting
+        Public Name As String
+        Public Caption As String
+        Public Width As Integer
+        Public IsVisible As Boolean
+    End Structure
+
+    Public Structure Margins
+        Public Left As Integer
+        Public Top As Integer
+        Public Right As Integer
+        Public Bottom As Integer
+    End Structure
+
+    ''' <summary>
+    ''' Indefinito is listed first and so has value 0, which is what a new StateHolder.State holds.
+    ''' </summary>
+    Public Enum ShapeType
+
+        Indefinito
+        Rettangolo
+        Linea
+
+    End Enum
+
+End Module
+End Namespace

@@ -1,0 +1,650 @@
+using DevComponents.DotNetBar.SuperGrid;
+using ElneTix;
+using GallaNor;
+using EvteLio.Properties;
+using System;
+using System.Data;
+using System.Diagnostics;
+using System.IO;
+using System.Windows.Forms;
+using System.Xml;
+
+namespace EvteLio
+{
+    public partial class FrmMDI : Form
+    {
+        private void SaveConfiguration()
+        {
+            SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "BasePeriodMultiplier", new JalroTec
+            (
+                sbDQMdGVeoU.Text
+            )
+            );
+            SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DataPercentage", new JalroTec
+            (
+                dhSQuOtTqge.Text
+            )
+            );
+            SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DataPercentageAfterTrigger", new JalroTec
+            (
+                iRPQursuvt3.Text
+            )
+            );
+            // The trigger type is stored as the selected index, and LoadConfiguration restores it
+            // as an index.
+            SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerType", new JalroTec
+            (
+                AnuQu4wU8jg.SelectedIndex
+            )
+            );
+            SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerChannelName", new JalroTec
+            (
+                mmnQu8vr3wl.Text
+            )
+            );
+            SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerChannelValue", new JalroTec
+            (
+                C6qQuUlhuGh.Text
+            )
+            );
+            string text = "";
+            if (ProjectLibrary.ActiveConfigurationChannelTable != null && ProjectLibrary.ActiveConfigurationChannelTable.Rows.Count > 0)
+            {
+                // The format is, for example,
+                // "<channellist><channel><name>A</name><autoscale>True</autoscale></channel></channellist>".
+                // A null or empty table stores an empty string, which LoadConfiguration skips.
+                text += "<channellist>";
+                foreach (DataRow dataRow in ProjectLibrary.ActiveConfigurationChannelTable.Rows)
+                {
+                    // TryGetValue leaves flag false for a channel missing from xdkQMlYFS1k, so
+                    // that channel is saved with autoscale False.
+                    string text2 = (string)dataRow["Name"];
+                    bool flag;
+                    xdkQMlYFS1k.TryGetValue(text2, out flag);
+                    text += "<channel>";
+                    text += "<name>";
+                    text += text2;
+                    text += "</name>";
+                    text += "<autoscale>";
+                    text += flag.ToString();
+                    text += "</autoscale>";
+                    text += "</channel>";
+                }
+                text += "</channellist>";
+            }
+            SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "EnabledChannels", new JalroTec
+            (
+                text
+            )
+            );
+        }
+        private void LoadConfiguration()
+        {
+            // Settings are restored only when the stored DeviceBaseName matches QdnQMuguEkc.Text,
+            // ignoring case. Otherwise every control keeps its current value.
+            if (SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DeviceBaseName", "").settingValue.ToUpper() == QdnQMuguEkc.Text.ToUpper())
+            {
+                string text = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DataPercentage", "").settingValue;
+                dhSQuOtTqge.Text = ( string.IsNullOrEmpty(text) ? dhSQuOtTqge.Text : text );
+                text = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DataPercentageAfterTrigger", "").settingValue;
+                iRPQursuvt3.Text = ( string.IsNullOrEmpty(text) ? iRPQursuvt3.Text : text );
+                text = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "TriggerType", "").settingValue;
+                if (!string.IsNullOrEmpty(text))
+                {
+                    // A negative stored index is clamped to 0. Values above the item count are not
+                    // clamped.
+                    int num = Convert.ToInt32(text);
+                    if (num < 0)
+                    {
+                        num = 0;
+                    }
+                    AnuQu4wU8jg.SelectedIndex = num;
+                }
+                else
+                {
+                    AnuQu4wU8jg.SelectedIndex = 0;
+                }
+                text = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "TriggerChannelName", "").settingValue;
+                // If the saved channel is not in the list, the first item is used. An empty list
+                // leaves the text as it is.
+                if (mmnQu8vr3wl.Items.Contains(text))
+                {
+                    mmnQu8vr3wl.Text = text;
+                }
+                else if (mmnQu8vr3wl.Items.Count > 0)
+                {
+                    mmnQu8vr3wl.Text=mmnQu8vr3wl.Items[0].ToString();
+                }
+                text = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "TriggerChannelValue", "").settingValue;
+                C6qQuUlhuGh.Text = ( string.IsNullOrEmpty(text) ? C6qQuUlhuGh.Text : text );
+                text = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "EnabledChannels", "").settingValue;
+                // This guard accepts only the shape SaveConfiguration writes. Text that does not
+                // start with "<channellist>", or has no channel entries, leaves the grid
+                // untouched.
+                if (!string.IsNullOrEmpty(text) && text.StartsWith("<channellist>") && text.Contains("<channel>"))
+                {
+                    try
+                    {
+                        DataSet dataSet = new DataSet();
+                        dataSet.ReadXml(XmlReader.Create(new StringReader(text)));
+                        foreach (DataRow dataRow in dataSet.Tables["channel"].Rows)
+                        {
+                            string text2 = Convert.ToString(dataRow["name"]);
+                            // bool.ToString writes "True" or "False", so the comparison lowercases
+                            // the text first.
+                            bool flag = Convert.ToString(dataRow["autoscale"]).ToLower() == "true";
+                            // Listed channels are switched on with their saved autoscale. Rows not
+                            // in the list are not cleared here, and a name that matches no row is
+                            // ignored.
+                            foreach (GridRow gridRow in ((GridContainer)r7BQuQ0xcus.PrimaryGrid).Rows)
+                            {
+                                if (Convert.ToString(gridRow.Cells["ChannelName"].Value) == text2)
+                                {
+                                    gridRow.Cells["EnabledChannel"].Value = true;
+                                    gridRow.Cells["AutoScale"].Value = flag;
+                                }
+                            }
+                        }
+                    }
+                    catch (Exception ex)
+                    {
+                        // Bad XML only gets logged. Grid rows updated before the failure keep
+                        // their new values.
+                        CommonModuleAC.SuperDebugPrint(ex.Message);
+                    }
+                }
+            }
+        }
+        private void StepProcessingProgress()
+        {
+            // The value counts up by one and wraps from 100 to 0, for example 99, 100, 0, 1.
+            if (n63QKry56Qo.Value == 100)
+            {
+                n63QKry56Qo.Value = 0;
+            }
+            else
+            {
+                n63QKry56Qo.Value += 1;
+            }
+            n63QKry56Qo.Refresh();
+        }
+        private bool CheckOscillogramAvailable()
+        {
+            // All three comparisons must pass before the recording status is read. The &&
+            // operators short-circuit, so the status channel is never read while the on-screen
+            // trigger, period, buffer or channel settings differ from the ECU's.
+            if (ProjectLibrary.MyOscilloscope.UITriggerDataMatchECUTriggerData(mmnQu8vr3wl.Text, (byte)AnuQu4wU8jg.SelectedIndex, C6qQuUlhuGh.Text) && ProjectLibrary.MyOscilloscope.UIPeriodAndDataBufferUsageDataMatchECUPeriodAndDataBufferUsageData(Convert.ToInt32(sbDQMdGVeoU.Text), Convert.ToInt32(dhSQuOtTqge.Text), Convert.ToInt32(iRPQursuvt3.Text)) && ProjectLibrary.MyOscilloscope.UIAcquiredChannelsListMatchesECUAcquiredChannelsList())
+            {
+                string s = "";
+                ProjectLibrary.ectserver.ReadChannelValue(ProjectLibrary.MyOscilloscope.DeviceFullName, ProjectLibrary.MyOscilloscope.XA_RecordingStatusAddress.name, ref s);
+                // If the read leaves s empty or non-numeric, the conversion throws, num stays 0,
+                // and the recording counts as not ready.
+                int num = 0;
+                try
+                {
+                    num = Convert.ToInt32(s);
+                }
+                catch
+                {
+                }
+                // Only a status value above 3 counts as a finished recording that can be shown.
+                if (num > 3)
+                {
+                    TgdQK6U2wFI.Enabled = true;
+                    return true;
+                }
+            }
+            // Every failing path ends here, so TgdQK6U2wFI is enabled only while the last check
+            // passed.
+            TgdQK6U2wFI.Enabled = false;
+            return false;
+        }
+        private void StartRedraw()
+        {
+            VwBQMsVTN01 = new Stopwatch();
+            VwBQMsVTN01.Start();
+            RedrawRequest();
+        }
+        private void ShowOscillogram_Click(object m, EventArgs o)
+        {
+            if (CheckOscillogramAvailable())
+            {
+                StartRedraw();
+            }
+        }
+        private void BasePeriodMultiplier_Changed(object m, EventArgs o)
+        {
+            CheckOscillogramAvailable();
+        }
+        private void DataPercentage_Changed(object m, EventArgs o)
+        {
+            CheckOscillogramAvailable();
+        }
+        private void DataPercentageAfterTrigger_Changed(object m, EventArgs o)
+        {
+            CheckOscillogramAvailable();
+        }
+        private void TriggerType_Changed(object m, EventArgs o)
+        {
+            CheckOscillogramAvailable();
+        }
+        private void TriggerChannelName_Changed(object m, EventArgs o)
+        {
+            CheckOscillogramAvailable();
+        }
+        private void TriggerChannelValue_Changed(object m, EventArgs o)
+        {
+            CheckOscillogramAvailable();
+        }
+        private void SaveToMDFFile_Click(object m, EventArgs o)
+        {
+            FolderBrowserDialog folderBrowserDialog = new FolderBrowserDialog
+            {
+                SelectedPath = SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("MDFDirectory", "").settingValue
+            };
+            // Cancelling returns before anything else happens, so the stored directory is kept and
+            // nothing is exported.
+            if (folderBrowserDialog.ShowDialog(this) == DialogResult.OK)
+            {
+                SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("MDFDirectory", new JalroTec(folderBrowserDialog.SelectedPath));
+
+            }
+            else return;
+
+            SaveDataToFile("MDF", folderBrowserDialog.SelectedPath);
+        }
+        private void SaveToCSVFile_Click(object m, EventArgs o)
+        {
+            FolderBrowserDialog folderBrowserDialog = new FolderBrowserDialog
+            {
+                SelectedPath = SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("CSVDirectory", "").settingValue
+            };
+            if (folderBrowserDialog.ShowDialog(this) == DialogResult.OK)
+            {
+
+                SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CSVDirectory", new JalroTec(folderBrowserDialog.SelectedPath));
+            }
+            else return;
+
+            SaveDataToFile("CSV", folderBrowserDialog.SelectedPath);
+
+        }
+
+
+        private void SaveDataToFile(string type,string directory)
+        {
+
+            // Export runs only while PkpQuX0Ny6b is disabled. Otherwise the call does nothing.
+            if (!PkpQuX0Ny6b.Enabled)
+            {
+
+                // Disabling the form blocks user input while rows are switched and exported. The
+                // matching re-enable comes after the loop, and the per-row catch lets the loop
+                // reach it.
+                this.Enabled = false;
+
+                // Remembers the active row so that its SizeContainer can be reapplied after the
+                // loop. The loop applies every row's container in turn.
+                int gridIndex = -1;
+                if (iqNQhHdwuUl.PrimaryGrid.ActiveRow != null)
+                {
+                    gridIndex = iqNQhHdwuUl.PrimaryGrid.ActiveRow.Index;
+                }
+                else if (iqNQhHdwuUl.PrimaryGrid.ActiveCell != null)
+                {
+                    gridIndex = iqNQhHdwuUl.PrimaryGrid.ActiveCell.RowIndex;
+                }
+
+                for (int i = 0; i < iqNQhHdwuUl.PrimaryGrid.Rows.Count; i++)
+                {
+
+                    // A failure on one row is logged and the loop moves on, so one bad export
+                    // never stops the rest.
+                    try
+                    {
+
+                        // dyhQMidfV2e is indexed by grid row, so it must hold at least one entry
+                        // per row. A missing entry throws and is logged by the catch below.
+                        SizeContainer sizeContainer = dyhQMidfV2e[i];
+                        ApplySizeContainer(sizeContainer);
+
+                        string fileName = Settings.Default.filePrefix + (string)((GridRow)iqNQhHdwuUl.PrimaryGrid.Rows[i]).Cells[qnkQhesIUXg].Value;
+
+
+                        switch (type)
+                        {
+
+                            case "MDF":
+                                {
+                                    // The dots are replaced before the extension is added, so the
+                                    // extension dot is the only one left. For example, prefix
+                                    // "Run" and cell "12/05 10:30.5" give "Run12_05 10_30_5.MDF".
+                                    fileName = fileName.Replace("/", "_").Replace(".", "_").Replace(":", "_");
+                                    fileName = fileName + ".MDF";
+                                    string pathTosave = Path.Combine(directory, fileName);
+                                    GLMQMJApJ4d.ExportToMDFFile(pathTosave, true);
+                                    break;
+                                }
+                            case "CSV":
+                                {
+                                    fileName = fileName.Replace("/", "_").Replace(".", "_").Replace(":", "_");
+                                    fileName = fileName + ".CSV";
+                                    string pathTosave = Path.Combine(directory, fileName);
+                                    GLMQMJApJ4d.ExportToCSVFile(V2JQhWogn2M.Checked, pathTosave, true);
+                                    break;
+                                }
+                        }
+                    }
+                    catch (Exception ex)
+                    {
+                        CommonModuleAC.SuperDebugPrint(ex.Message);
+                    }
+
+                }
+                if (gridIndex > -1)
+                {
+                    SizeContainer sizeContainer = dyhQMidfV2e[gridIndex];
+
+                    ApplySizeContainer(sizeContainer);
+                }
+                this.Enabled = true;
+            }
+        }
+        private void SelectVisibleRange_Click(object m, EventArgs o)
+        {
+        }
+        private void FileNamePrefix_TextChanged(object m, EventArgs o)
+        {
+            // Assigning Text moves the caret, so the caret position is saved and restored. Setting
+            // Text raises this handler again, but that second pass finds nothing left to strip.
+            int selectionStart = KWDQK2tArkp.SelectionStart;
+            KWDQK2tArkp.Text = RemoveInvalidChars(KWDQK2tArkp.Text);
+            KWDQK2tArkp.SelectionStart = selectionStart;
+            Settings.Default.filePrefix = KWDQK2tArkp.Text;
+            Settings.Default.Save();
+        }
+        /// <summary>
+        /// Removes invalid characters from the name.
+        /// </summary>
+        /// <param name="name">The name.</param>
+        private string RemoveInvalidChars(string name)
+        {
+            // Splitting on the invalid characters and joining the pieces drops them, so "a:b?c"
+            // becomes "abc".
+            return string.Concat(name.Split(Path.GetInvalidFileNameChars()));
+        }
+        private void TimerExternalControl_Tick(object m, EventArgs o)
+        {
+            // WndProc sets this flag to 1. State 2 sends the notification once and moves to 3, so
+            // it is never sent twice.
+            if (ProjectLibrary.extern_pending_notify_flag == 2)
+            {
+                Send_Message_To_ECTDN_MAINMENU_MSG_MANAGER(1);
+                ProjectLibrary.extern_pending_notify_flag = 3;
+            }
+            // Quitting waits until this is the only open form, so an open dialog delays the close
+            // to a later tick. The timer is stopped so Close is not re-entered, and it restarts
+            // only if Close throws, so the close is retried.
+            if ((ProjectLibrary.extern_pending_quit) && (Application.OpenForms.Count == 1))
+            {
+                XwFQKlWtwan.Enabled = false;
+                try
+                {
+                    Close();
+                }
+                catch
+                {
+
+                    XwFQKlWtwan.Enabled = true;
+                }
+                return;
+            }
+
+
+            // kqLQM6JSmAd is set by the first Paint, so window commands wait until the form has
+            // been drawn. The received flag is cleared even when other forms are open, so such a
+            // command is dropped.
+            if (ProjectLibrary.extern_pending_windowstate_received && kqLQM6JSmAd)
+            {
+                ProjectLibrary.extern_pending_windowstate_received = false;
+                if (Application.OpenForms.Count == 1)
+                {
+                    try
+                    {
+                        // Only changes into or out of Minimized are applied. A request to switch
+                        // between Normal and Maximized is ignored.
+                        if ((WindowState == FormWindowState.Minimized) && (ProcessAndWindowModule.NumeroInWindowState
+                            ((short)ProjectLibrary.extern_pending_windowstate_val) != FormWindowState.Minimized) ||
+                            (WindowState != FormWindowState.Minimized) && (ProcessAndWindowModule.NumeroInWindowState
+                            ((short)ProjectLibrary.extern_pending_windowstate_val) == FormWindowState.Minimized))
+                        {
+                            WindowState = ProcessAndWindowModule.NumeroInWindowState
+                                 ((short)ProjectLibrary.extern_pending_windowstate_val);
+                        }
+                    }
+                    catch
+                    {
+                    }
+
+                }
+                // Returning here leaves the fit and reload steps for a later tick, so each tick
+                // handles at most one of these commands.
+                return;
+            }
+
+
+            if (tVAQMnsaPDA && kqLQM6JSmAd)
+            {
+                tVAQMnsaPDA = false;
+                /*------------------------------*/
+                // Fit the form inside its screen
+                /*------------------------------*/
+                FormAndControlModule.maximizeForm(Screen.FromControl(this), this);
+
+            }
+
+
+            // A reload waits while PkpQuX0Ny6b is enabled. The flag stays set until then, so the
+            // reload runs on the first tick after it is disabled.
+            if (ProjectLibrary.extern_Pending_reload_DEVICE && !this.PkpQuX0Ny6b.Enabled)
+            {
+                ProjectLibrary.extern_Pending_reload_DEVICE = false;
+                // The device is chosen first so that the combo box, channel grid and configuration
+                // are rebuilt from the new device.
+                InitializeDeviceSelection();
+                ReGenerateButtonStateModeComboB();
+                ReGenerateChannelSelectionSGridCtrl();
+                ReGenerateConfiguration();
+            }
+
+        }
+        void Send_Message_To_ECTDN_MAINMENU_MSG_MANAGER(int program_function_id)
+        {
+            try
+            {
+
+                IntPtr ECT_daemon_mainmenu_window_handler = ProcessAndWindowModule.GetWindowHandleFromWindowName(null, "ELVENO_ECTDN_MAINMENU_MSG_MANAGER");
+
+                // A zero handle means no window had that name, so nothing is sent. Any exception
+                // is swallowed, so the notification is best effort.
+                if (ECT_daemon_mainmenu_window_handler.ToInt32() != 0) MessageModule.SuperSendMessage
+                   (ECT_daemon_mainmenu_window_handler, CommonModuleAC.WM_ECTDN_NOTIFY, 9, program_function_id);
+
+            }
+            catch
+            {
+            }
+        }
+        /// <summary>
+        /// Each message only sets ProjectLibrary flags and values. The timer tick does the actual
+        /// work later, outside message dispatch. base.WndProc runs for every message, these
+        /// included.
+        /// </summary>
+        protected override void WndProc(ref Message m)
+        {
+            if (m.Msg == StaticWindowsMessageClass.WM_ECTDN_NOTIFY_REQUEST())
+            {
+                MessageModule.SendDebugMessage(9, "WM notify request");
+                ProjectLibrary.extern_pending_notify_flag = 1;
+
+            }
+            else if (m.Msg == StaticWindowsMessageClass.WM_ECTDN_LANGUAGE())
+            {
+
+                MessageModule.SendDebugMessage(9, "WM set language");
+
+            }
+            else if (m.Msg == StaticWindowsMessageClass.WM_ECTDN_CLOSE())
+            {
+                MessageModule.SendDebugMessage(9, "WM close");
+
+                ProjectLibrary.extern_pending_quit = true;
+
+            }
+            else if (m.Msg == StaticWindowsMessageClass.WM_ECTDN_WINDOWSTATE())
+            {
+                MessageModule.SendDebugMessage(9, "WM set window state");
+
+                // The received flag is set before the value is read. If reading WParam fails, the
+                // earlier stored value is used.
+                ProjectLibrary.extern_pending_windowstate_received = true;
+
+                try
+                {
+                    ProjectLibrary.extern_pending_windowstate_val = Convert.ToInt32(m.WParam);
+                }
+                catch (Exception ex)
+                {
+
+                    MessageModule.SendDebugMessage(9, "Error while trying to get window state value : " + ex.Message + " " + m.WParam.ToString());
+                }
+
+            }
+            else if (m.Msg == StaticWindowsMessageClass.WM_ECTDN_CEILING())
+            {
+                MessageModule.SendDebugMessage(9, "WM set ceiling");
+
+                ProjectLibrary.extern_pending_Ceiling_received = true;
+
+                try
+                {
+                    // On a 64-bit process, ToInt32 throws OverflowException when WParam is outside
+                    // the int range. The error is logged and the received flag stays set with the
+                    // old value.
+                    ProjectLibrary.extern_Pending_Ceiling_value = m.WParam.ToInt32();
+
+                }
+                catch (Exception ex)
+                {
+                    MessageModule.SendDebugMessage(9, "Error while trying to get ceiling value : " + ex.Message + " " + m.WParam.ToString());
+
+                }
+
+            }
+            else if (m.Msg == StaticWindowsMessageClass.WM_ECTDN_ALIGN_TOP())
+            {
+                MessageModule.SendDebugMessage(9, "WM set top");
+
+                ProjectLibrary.extern_Pending_Top_alignment = true;
+
+                try
+                {
+                    ProjectLibrary.extern_Pending_Top_value = m.WParam.ToInt32();
+
+                }
+                catch (Exception ex)
+                {
+                    MessageModule.SendDebugMessage(9, "Error while trying to get top value : " + ex.Message + " " + m.WParam.ToString());
+
+                }
+
+            }
+            else if (m.Msg == StaticWindowsMessageClass.WM_ECTDN_ALIGN_LEFT())
+            {
+                MessageModule.SendDebugMessage(9, "WM set left");
+
+                ProjectLibrary.extern_Pending_Left_alignment = true;
+
+                try
+                {
+                    ProjectLibrary.extern_Pending_Left_value = m.WParam.ToInt32();
+
+                }
+                catch (Exception ex)
+                {
+                    MessageModule.SendDebugMessage(9, "Error while trying to get left value : " + ex.Message + " " + m.WParam.ToString());
+
+                }
+
+            }
+            else if (m.Msg == StaticWindowsMessageClass.WM_ECTDN_ALIGN_HEIGHT())
+            {
+                MessageModule.SendDebugMessage(9, "WM set height");
+
+                ProjectLibrary.extern_Pending_Height_alignment = true;
+
+                try
+                {
+                    ProjectLibrary.extern_Pending_Height_value = m.WParam.ToInt32();
+
+                }
+                catch (Exception ex)
+                {
+                    MessageModule.SendDebugMessage(9, "Error while trying to get height value : " + ex.Message + " " + m.WParam.ToString());
+
+                }
+
+            }
+            else if (m.Msg == StaticWindowsMessageClass.WM_ECTDN_ALIGN_WIDTH())
+            {
+                MessageModule.SendDebugMessage(9, "WM set width");
+
+                ProjectLibrary.extern_Pending_Width_alignment = true;
+
+                try
+                {
+                    ProjectLibrary.extern_Pending_Width_value = m.WParam.ToInt32();
+
+                }
+                catch (Exception ex)
+                {
+                    MessageModule.SendDebugMessage(9, "Error while trying to get width value : " + ex.Message + " " + m.WParam.ToString());
+
+                }
+
+            }
+            else if (m.Msg == StaticWindowsMessageClass.WM_ECTDN_RELOAD_DEVICE())
+            {
+                MessageModule.SendDebugMessage(9, "RELOAD DEVICE");
+
+                ProjectLibrary.extern_Pending_reload_DEVICE = true;
+
+            }
+
+
+            base.WndProc(ref m);
+        }
+        private void FrmMDI_Paint(object m, PaintEventArgs o)
+        {
+            kqLQM6JSmAd = true;
+        }
+        private void FrmMDI_Closed(object m, EventArgs o)
+        {
+        }
+        /// <summary>
+        /// Releases unmanaged and - optionally - managed resources.
+        /// </summary>
+        /// 
+        /// <param name="disposing"><b>true</b> to release both managed and unmanaged resources; <b>false</b> to release only unmanaged resources.</param>
+        protected override void Dispose(bool disposing)
+        {
+            // GMEQMYKFR6L is released only on an explicit Dispose, not when called from a
+            // finalizer.
+            if (disposing && this.GMEQMYKFR6L != null)
+            {
+                this.GMEQMYKFR6L.Dispose();
+            }
+            base.Dispose(disposing);
+        }
+    }
+}

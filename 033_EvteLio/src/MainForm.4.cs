@@ -1,0 +1,53 @@
+using System;
+using System.Windows.Forms;
+
+namespace EvteLio
+{
+	public partial class MainForm : Form
+	{
+		/// <summary>
+		/// One waveform, with parallel TimeStamps and Values arrays both Length entries long.
+		/// </summary>
+		private class WaveformBuffer
+		{
+			public double[] TimeStamps;
+			public double[] Values;
+			public double ScaleFactor;
+			public double ScaleOffset;
+			public int Length;
+
+			public WaveformBuffer(int size)
+			{
+				Array.Resize(ref TimeStamps, size);
+				Array.Resize(ref Values, size);
+				Length = size;
+			}
+		}
+
+		private class AcquisitionRecord
+		{
+			public WaveformBuffer[] Buffers;
+			public int RowCount;
+			public int ColumnCount;
+			public double MinValue;
+			public double MaxValue;
+
+			/// <summary>
+			/// Allocates rowCount buffers of columnCount samples each. MinValue and MaxValue are
+			/// left at zero.
+			/// </summary>
+			public AcquisitionRecord(int rowCount, int columnCount)
+			{
+				Array.Resize(ref Buffers, rowCount);
+				for (int i = 0; i < rowCount; i++)
+				{
+					Buffers[i] = new WaveformBuffer(columnCount);
+				}
+				RowCount = rowCount;
+				ColumnCount = columnCount;
+			}
+		}
+
+		private delegate void UpdateCallback();
+	}
+}

@@ -1,0 +1,415 @@
+using DevComponents.DotNetBar;
+using DevComponents.DotNetBar.SuperGrid;
+using ElneTix;
+using ZentaRio;
+using GallaNor;
+using EvteLio.Properties;
+using System;
+using System.Data;
+using System.Diagnostics;
+using System.IO;
+using System.IO.Ports;
+using System.Windows.Forms;
+using System.Xml;
+
+namespace EvteLio
+{
+  public partial class frmMDI : Form
+  {
+  
+    /// <summary>
+    /// This function stores the EFIChart's settings to the Application settings
+    /// </summary>
+    private void UpdateAppSettings()
+    {
+      // Store Oscilloscope settings.
+      //
+      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "BasePeriodMultiplier", new JalroTec(bZOmZBgCq5k.Text));
+      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DataPercentage", new JalroTec(kJomZnAY7m1.Text));
+      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DataPercentageAfterTrigger", new JalroTec(y01mZ3BjEd4.Text));
+
+      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerType", new JalroTec(mb6mZletr3P.SelectedIndex));
+      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerChannelName", new JalroTec(cccmZbtMxqK.Text));
+
+      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerChannelValue", new JalroTec(FdkmZrZxAlq.Text));
+
+      // The channel list stays empty when there is no active channel table or it has no rows. The
+      // restore code relies on this to skip parsing.
+      String channellist = "";
+      if ((ProjectLibrary.ActiveConfigurationChannelTable != null) && (ProjectLibrary.ActiveConfigurationChannelTable.Rows.Count > 0))
+      {
+        channellist += "<channellist>";
+
+        foreach (DataRow rw in ProjectLibrary.ActiveConfigurationChannelTable.Rows)
+        {
+          String channelname = (String)rw["Name"];
+          bool autoscale;
+          // A channel with no autoscale entry leaves autoscale at false.
+          wuimrN0DkAJ.TryGetValue(channelname, out autoscale);
+
+          channellist += "<channel>";
+          channellist += "<name>";
+          channellist += channelname;
+          channellist += "</name>";
+          channellist += "<autoscale>";
+          channellist += autoscale.ToString();
+          channellist += "</autoscale>";
+          channellist += "</channel>";
+        }
+
+        channellist += "</channellist>";
+      }
+
+      SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "EnabledChannels", new JalroTec(channellist));
+    }
+
+    /// <summary>
+    /// This function restores the Application Settings to this EFIChart in the GUI
+    /// </summary>
+    private void RestoreUIAppSettings()
+    {
+      bool settingGood = true;
+      
+      // Settings are restored only when the stored device base name matches the one shown,
+      // ignoring case. Otherwise every control keeps its current value.
+      if (SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DeviceBaseName", "").settingValue.ToUpper() != Q0dmZVZXO59.Text.ToUpper()) 
+        { settingGood = false; }
+      
+      if (settingGood) 
+      {
+        
+        String value = "";
+
+        value = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DataPercentage", "").settingValue;
+        // An empty stored value leaves the current text unchanged, so a first run keeps the
+        // defaults.
+        kJomZnAY7m1.Text = string.IsNullOrEmpty(value) == true ? kJomZnAY7m1.Text : value;
+
+        value = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DataPercentageAfterTrigger", "").settingValue;
+        y01mZ3BjEd4.Text = string.IsNullOrEmpty(value) == true ? y01mZ3BjEd4.Text : value;
+
+        value = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "TriggerType", "").settingValue;
+        if (String.IsNullOrEmpty(value) == false)
+        {
+            // A non-numeric stored value throws here. A negative index is clamped to 0.
+            int triggerType = Convert.ToInt32(value);
+            if (triggerType < 0) { triggerType = 0; }
+            mb6mZletr3P.SelectedIndex = triggerType;
+        }
+        else
+        {
+            mb6mZletr3P.SelectedIndex = 0;
+        }
+
+        value = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "TriggerChannelName", "").settingValue;
+        // The saved trigger channel is used only if the device still offers it. Otherwise the
+        // first entry is used, and an empty list leaves the text as it is.
+        if (cccmZbtMxqK.Items.Contains(value))
+        {
+            cccmZbtMxqK.Text = value;
+        }
+        else if (cccmZbtMxqK.Items.Count > 0)
+        {
+            cccmZbtMxqK.Text = cccmZbtMxqK.Items[0].ToString();
+        }
+
+        value = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "TriggerChannelValue", "").settingValue;
+        FdkmZrZxAlq.Text = string.IsNullOrEmpty(value) == true ? FdkmZrZxAlq.Text : value;
+
+        value = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "EnabledChannels", "").settingValue;
+        // The value is parsed only when it looks like a saved channel list. The stored value is
+        // the empty string whenever no channels were enabled at save time.
+        if ((string.IsNullOrEmpty(value) == false) && value.StartsWith("<channellist>") && value.Contains("<channel>"))
+        {
+            try
+            {
+              
+              DataSet ds = new DataSet();
+              ds.ReadXml(XmlReader.Create(new StringReader(value)));
+              DataTable dt = ds.Tables["channel"];
+              
+              foreach (DataRow dr in dt.Rows)
+              {
+                string channelname = Convert.ToString(dr["name"]);
+                // The stored value comes from bool.ToString(), which writes "True", so the
+                // comparison lowercases it first.
+                bool channelautoscale = Convert.ToString(dr["autoscale"]).ToLower() == "true";
+                foreach (GridRow row in BQ7mZLhJat2.PrimaryGrid.Rows)
+                {
+                  if (Convert.ToString(row.Cells["ChannelName"].Value) == channelname)
+                  {
+                    // Only rows named in the saved list are changed. Rows that are not listed keep
+                    // their current enabled and autoscale state.
+                    row.Cells["EnabledChannel"].Value = true;
+                    row.Cells["AutoScale"].Value = channelautoscale;
+                  }
+                }
+              }
+
+            }
+            catch (Exception err)
+            {
+              GallaNor.CommonModuleAC.SuperDebugPrint(err.Message);
+            }
+        }
+
+      }   
+    }
+
+    /// <summary>
+    /// This function advances the circular progress indicator by one step and wraps at 100.
+    /// </summary>
+    private void StepProgressBar()
+    {
+      // The value counts 0 to 100 and then wraps. For example, 99 becomes 100 and then 0.
+      if (surmc3Kgipm.Value == 100)
+      {
+        surmc3Kgipm.Value = 0;
+      }
+      else
+      {
+        surmc3Kgipm.Value += 1;
+      }
+      // Refresh repaints immediately, so progress shows even while this thread is busy.
+      surmc3Kgipm.Refresh();
+    }
+
+    /// <summary>
+    /// This function checks whether the setup in the GUI matches the setup in the device
+    /// and whether the device is recording. Only then the start logging button is enabled.
+    /// </summary>
+    private bool CheckSetupMatchesDevice()
+    {
+      // The checks short-circuit in this order: trigger, then period and buffer usage, then
+      // acquired channels. The recording status is read only when all three match.
+      if (ProjectLibrary.MyOscilloscope.UITriggerDataMatchECUTriggerData(cccmZbtMxqK.Text, (byte)mb6mZletr3P.SelectedIndex, FdkmZrZxAlq.Text)
+        && ProjectLibrary.MyOscilloscope.UIPeriodAndDataBufferUsageDataMatchECUPeriodAndDataBufferUsageData(Convert.ToInt32(bZOmZBgCq5k.Text), Convert.ToInt32(kJomZnAY7m1.Text), Convert.ToInt32(y01mZ3BjEd4.Text))
+        && ProjectLibrary.MyOscilloscope.UIAcquiredChannelsListMatchesECUAcquiredChannelsList())
+      {
+        string recordingStatus = "";
+        ProjectLibrary.ectserver.ReadChannelValue(ProjectLibrary.MyOscilloscope.DeviceFullName, ProjectLibrary.MyOscilloscope.XA_RecordingStatusAddress.name, ref recordingStatus);
+        int status = 0;
+        try
+        {
+          // If the status text is not numeric, the status stays 0 and the button stays disabled.
+          status = Convert.ToInt32(recordingStatus);
+        }
+        catch
+        {
+        }
+        // Logging is allowed only when the device reports a recording status above 3.
+        if (status > 3)
+        {
+          cZbmcvFoLiN.Enabled = true;
+          return true;
+        }
+      }
+      cZbmcvFoLiN.Enabled = false;
+      return false;
+    }
+
+    /// <summary>
+    /// This function restarts the stopwatch and starts logging.
+    /// </summary>
+    private void StartLoggingWithoutConfigurationTransfer()
+    {
+      // A new stopwatch each time means elapsed time counts from this start, not from an earlier
+      // run.
+      jQemrIggoWe = new Stopwatch();
+      jQemrIggoWe.Start();
+      mAJmrDSLo4l();
+    }
+
+    private void startLoggingButtonItem_Click(object sender, EventArgs e)
+    {
+      // The match is checked again on click, because the device state may have changed since the
+      // last edit.
+      if (CheckSetupMatchesDevice())
+      {
+        StartLoggingWithoutConfigurationTransfer();
+      }
+    }
+
+    /// <summary>
+    /// Every edit of an acquisition or trigger control re-runs the check, so the start button
+    /// always reflects the current setup.
+    /// </summary>
+    private void BasePeriodTextboxItem_TextModified(object sender, System.EventArgs e)
+    {
+      CheckSetupMatchesDevice();
+    }
+
+    private void DataPercentageTextboxItem_TextModified(object sender, System.EventArgs e)
+    {
+      CheckSetupMatchesDevice();
+    }
+
+    private void dataPercentageAfterTrigTextboxItem_TextModified(object sender, EventArgs e)
+    {
+      CheckSetupMatchesDevice();
+    }
+
+    private void triggerComboBoxItem_SelectedIndexChanged(object sender, EventArgs e)
+    {
+      CheckSetupMatchesDevice();
+    }
+
+    private void triggerchannelnameComboBoxItem_SelectedIndexChanged(object sender, EventArgs e)
+    {
+      CheckSetupMatchesDevice();
+    }
+
+    private void triggervalueTextboxItem_TextModified(object sender, EventArgs e)
+    {
+      CheckSetupMatchesDevice();
+    }
+
+    /// <summary>
+    /// Lets the user choose a directory and exports all recordings as MDF files.
+    /// </summary>
+    private void exportAllToMDFButtonItem_Click(object sender, EventArgs e)
+    {
+      FolderBrowserDialog folderDialog = new FolderBrowserDialog();
+      folderDialog.SelectedPath = SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("MDFDirectory", "").settingValue;
+      // Cancelling returns without exporting. A confirmed folder is remembered for next time.
+      if (folderDialog.ShowDialog(this) == DialogResult.OK)
+      {
+        SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("MDFDirectory", new JalroTec(folderDialog.SelectedPath));
+      }
+      else
+      {
+        return;
+      }
+      ExportAllRecordings("MDF", folderDialog.SelectedPath);
+    }
+
+    /// <summary>
+    /// Lets the user choose a directory and exports all recordings as CSV files.
+    /// </summary>
+    private void exportAllToCSVButtonItem_Click(object sender, EventArgs e)
+    {
+      FolderBrowserDialog folderDialog = new FolderBrowserDialog();
+      folderDialog.SelectedPath = SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("CSVDirectory", "").settingValue;
+      if (folderDialog.ShowDialog(this) == DialogResult.OK)
+      {
+        SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CSVDirectory", new JalroTec(folderDialog.SelectedPath));
+      }
+      else
+      {
+        return;
+      }
+      ExportAllRecordings("CSV", folderDialog.SelectedPath);
+    }
+
+    /// <summary>
+    /// Loads every recording of the list one after the other and exports it into the given directory.
+    /// Afterwards the previously selected recording is loaded again.
+    /// </summary>
+    private void ExportAllRecordings(string format, string directory)
+    {
+      // Export runs only while that control is disabled.
+      if (!pZTmZ2kr6R0.Enabled)
+      {
+        // The form is disabled during the loop so user input cannot change the selection or the
+        // loaded recording.
+        this.Enabled = false;
+
+        // The selected row is taken from the active row, or else from the active cell. It stays -1
+        // when nothing is selected, and then nothing is reloaded afterwards.
+        int activeIndex = -1;
+        if (sbumcgVGOK2.PrimaryGrid.ActiveRow != null)
+        {
+          activeIndex = sbumcgVGOK2.PrimaryGrid.ActiveRow.Index;
+        }
+        else if (sbumcgVGOK2.PrimaryGrid.ActiveCell != null)
+        {
+          activeIndex = sbumcgVGOK2.PrimaryGrid.ActiveCell.RowIndex;
+        }
+
+        for (int i = 0; i < sbumcgVGOK2.PrimaryGrid.Rows.Count; i++)
+        {
+          // Each recording has its own try block, so one failed load or write does not stop the
+          // remaining exports.
+          try
+          {
+            frmMDI.wtYbPLm6YdRlrfLShFFx recording = kM6mr7ESv1o[i];
+            // The recording must be loaded before exporting, because the export writes whatever
+            // the chart currently holds.
+            ARamr8rZRSo(recording);
+            // The name is the stored prefix followed by the row's cell text.
+            string fileName = Settings.Default.filePrefix + (string)((GridRow)sbumcgVGOK2.PrimaryGrid.Rows[i]).Cells[fn6mcWgKQQK].Value;
+            switch (format)
+            {
+              case "MDF":
+                // Slashes, dots and colons become underscores, so the only dot left is the one
+                // before the extension. For example, "12.03/24 10:15" becomes "12_03_24
+                // 10_15.MDF".
+                fileName = fileName.Replace("/", "_").Replace(".", "_").Replace(":", "_") + ".MDF";
+                string mdfPath = Path.Combine(directory, fileName);
+                tLsmZhMqvqg.ExportToMDFFile(mdfPath, true);
+                break;
+              case "CSV":
+                // The CSV export uses the same sanitising as the MDF export so both formats
+                // produce matching base names.
+                fileName = fileName.Replace("/", "_").Replace(".", "_").Replace(":", "_") + ".CSV";
+                string csvPath = Path.Combine(directory, fileName);
+                tLsmZhMqvqg.ExportToCSVFile(kavmcSUY5px.Checked, csvPath, true);
+                break;
+            }
+          }
+          catch (Exception err)
+          {
+            GallaNor.CommonModuleAC.SuperDebugPrint(err.Message);
+          }
+        }
+
+        // Reloading the previously selected recording restores what the user saw before the
+        // export.
+        if (activeIndex > -1)
+        {
+          frmMDI.wtYbPLm6YdRlrfLShFFx activeRecording = kM6mr7ESv1o[activeIndex];
+          ARamr8rZRSo(activeRecording);
+        }
+
+        this.Enabled = true;
+      }
+    }
+
+    private void exportSettingsButtonItem_Click(object sender, EventArgs e)
+    {
+    }
+
+    /// <summary>
+    /// Removes invalid characters from the file prefix and stores it in the settings.
+    /// </summary>
+    private void filePrefixTextboxItem_TextChanged(object sender, EventArgs e)
+    {
+      // Assigning Text resets the caret, so its position is saved and put back. The assignment
+      // raises this handler again, and that second pass leaves the text unchanged.
+      int selectionStart = fRjmcuc5eUn.SelectionStart;
+      fRjmcuc5eUn.Text = RemoveInvalidFileNameChars(fRjmcuc5eUn.Text);
+      fRjmcuc5eUn.SelectionStart = selectionStart;
+      Settings.Default.filePrefix = fRjmcuc5eUn.Text;
+      // The prefix is saved on every keystroke, so the export uses it even if the window is closed
+      // without confirming.
+      Settings.Default.Save();
+    }
+
+    private string RemoveInvalidFileNameChars(string text)
+    {
+      // Splitting on the invalid characters and joining the pieces drops those characters. For
+      // example, "a:b?c" becomes "abc".
+      return string.Concat(text.Split(Path.GetInvalidFileNameChars()));
+    }
+
+    protected override void Dispose(bool disposing)
+    {
+      // That object is disposed only on an explicit dispose, not during finalization.
+      if (disposing && vg4mZtvKNf9 != null)
+      {
+        vg4mZtvKNf9.Dispose();
+      }
+      base.Dispose(disposing);
+    }
+  }
+}

@@ -1,0 +1,394 @@
+using System.Collections.Generic;
+using System.Text.RegularExpressions;
+
+namespace lib_a2lgen_DN
+{
+    public partial class A2LGen
+    {
+        /// <summary>
+        /// Writes one COMPU_METHOD and its MEASUREMENT for a record. The conversion name
+        /// "&lt;FactoryName&gt;.CONV" is declared here and referenced again inside the MEASUREMENT,
+        /// so both must use the same name.
+        /// </summary>
+        private void WriteMeasurement(MapCurveRecord o)
+        {
+            // Records inside the address range are written only as a group. No COMPU_METHOD or
+            // MEASUREMENT is produced for them.
+            if (IsInAddressRange(o.SingleValueByteSize, o.ByteSize))
+            {
+                WriteAsGroup(o);
+                return;
+            }
+            var sOffset = ChangeIndent(0);
+            double offset, factor, ratio, shift;
+            output.Append(sOffset).Append("/begin COMPU_METHOD ");
+            output.Append(o.FactoryName).Append(".CONV").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\"").Append(o.Unit).Append("\"").Append(StaticClass.LineEnding);
+            var format = "";
+            // A Format3 that names a known table gives a verbal conversion, which always has a
+            // fixed "%3.0" format and the 1:1 scaling.
+            if (tableNames.Contains(o.Format3))
+            {
+                format = "\"%3.0\"";
+                output.Append(sOffset).Append("\t").Append("TAB_VERB ").Append("\"").Append("%3.0").Append("\"")
+                    .Append(" ").Append("\"").Append("\"").Append(StaticClass.LineEnding);
+                output.Append(sOffset).Append("\t").Append("COMPU_TAB_REF ").Append(o.Format3)
+                    .Append(StaticClass.LineEnding);
+                var key = new ScalingEntry {Id = o.Format3};
+                // The scaling entry for a table name is taken from the list without a presence
+                // check.
+                scalingList.Scalings.TryGetValue(key.Id, out var value);
+                // Sets the shared entry to the 1:1 identity (Max 0, MaxEdit 1, Min 1, MinEdit 0),
+                // so the limits below are worked out on raw values. Later readers of this entry
+                // see these values too.
+                value.Min = 1d;
+                value.Max = 0d;
+                value.MinEdit = 0d;
+                value.MaxEdit = 1d;
+                // The mapping Max->offset, MaxEdit->factor, Min->ratio and MinEdit->shift must
+                // match the one in the RAT_FUNC branch and in PrepareMeasurement, because
+                // CalculateLimit relies on it.
+                offset = value.Max;
+                factor = value.MaxEdit;
+                ratio = value.Min;
+                shift = value.MinEdit;
+            }
+            else
+            {
+                format = Format(o.FormatString);
+                output.Append(sOffset).Append("\t").Append("RAT_FUNC ").Append(format).Append(StaticClass.LineEnding);
+                output.Append(sOffset).Append("\t").Append("\"").Append(o.VariableName).Append("\"")
+                    .Append(StaticClass.LineEnding);
+                output.Append(sOffset).Append("\t").Append("COEFFS").Append(StaticClass.LineEnding);
+                output.Append(sOffset).Append("\t").Append("0").Append(StaticClass.LineEnding);
+                if (!string.IsNullOrEmpty(o.Format3))
+                {
+                    var key = new ScalingEntry {Id = o.Format3};
+                    // An unknown scaling id counts as one error and stops this record. The lines
+                    // already appended to output are kept.
+                    if (!scalingList.Scalings.ContainsKey(key.Id))
+                    {
+                        warnings.Append("Var_ScalingID >").Append(o.Format3)
+                            .Append("< not found!!! Variable name : ").Append(o.FactoryName).Append(StaticClass.LineEnding);
+                        errorCount++;
+                        return;
+                    }
+                    scalingList.Scalings.TryGetValue(key.Id, out var value);
+                    offset = value.Max;
+                    factor = value.MaxEdit;
+                    ratio = value.Min;
+                    shift = value.MinEdit;
+                }
+                else
+                {
+                    // With no scaling id, the record's own Min/Max values act as the coefficients.
+                    // PrepareMeasurement sets these to the identity first.
+                    offset = o.MaxValue;
+                    factor = o.MaxEditValue;
+                    ratio = o.MinValue;
+                    shift = o.MinEditValue;
+                }
+                // Coefficients are written in the order 0, -factor, offset, 0, shift, -ratio. For
+                // the identity scaling this gives 0, -1, 0, 0, 0, -1.
+                output.Append(sOffset).Append("\t").Append(FormatDouble(-1 * factor, 'f')).Append(StaticClass.LineEnding);
+                output.Append(sOffset).Append("\t").Append(FormatDouble(offset, 'f')).Append(StaticClass.LineEnding);
+                output.Append(sOffset).Append("\t").Append("0").Append(StaticClass.LineEnding);
+                output.Append(sOffset).Append("\t").Append(FormatDouble(shift, 'f')).Append(StaticClass.LineEnding);
+                output.Append(sOffset).Append("\t").Append(FormatDouble(-1 * ratio, 'f')).Append(StaticClass.LineEnding);
+            }
+            output.Append(sOffset).Append("/end COMPU_METHOD").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("/begin MEASUREMENT ");
+            output.Append(o.FactoryName).Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\"").Append(o.Unit).Append("\"").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append(GetDataTypeName((int)o.ByteSize, o.IsSigned, o.IsEquiSpaced)).Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append(o.FactoryName).Append(".CONV").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("0").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("0").Append(StaticClass.LineEnding);
+            // The lower limit comes first and the upper limit second (true, then false). Both come
+            // from the element byte size and signedness under the same scaling.
+            output.Append(sOffset).Append("\t")
+                .Append(FormatDouble(
+                    StaticClass.CalculateLimit((int)o.ByteSize, o.IsSigned, true, ratio, offset, shift, factor),
+                    'f')).Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t")
+                .Append(FormatDouble(
+                    StaticClass.CalculateLimit((int)o.ByteSize, o.IsSigned, false, ratio, offset, shift,
+                        factor), 'f')).Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("FORMAT ").Append(format).Append(StaticClass.LineEnding);
+            // The address is written as uppercase hex without padding, so 4660 becomes 0x1234.
+            output.Append(sOffset).Append("\t").Append("ECU_ADDRESS 0x")
+                .Append(o.SingleValueByteSize.ToString("X"))
+                .Append(StaticClass.LineEnding);
+            // The description becomes a display identifier only when it matches the graph filter.
+            // Otherwise the line is left out.
+            if (new Regex(StaticClass.graph_filter, RegexOptions.IgnoreCase).Match(o.Description).Success)
+            {
+                output.Append(sOffset).Append("\t").Append("DISPLAY_IDENTIFIER ").Append(o.Description)
+                    .Append(StaticClass.LineEnding);
+            }
+            output.Append(sOffset).Append("\t").Append("READ_WRITE").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("/begin IF_DATA ASAP1B_CCP").Append(StaticClass.LineEnding);
+            // The blob takes the same hex address, followed by the size in bytes.
+            output.Append(sOffset).Append("\t").Append("\t").Append("KP_BLOB 0x0 0x").Append(o.SingleValueByteSize.ToString("X")).Append(" ").Append(FormatPlain(o.ByteSize))
+                .Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("/end IF_DATA").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("/begin IF_DATA CANAPE_EXT").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\t").Append("100").Append(StaticClass.LineEnding);
+            var text = o.FactoryName;
+            // Bracketed indices are rewritten for the link-map name, so "x[3]" becomes "x._3_".
+            text = text.Replace("[", "._");
+            text = text.Replace("]", "_");
+            output.Append(sOffset).Append("\t").Append("\t").Append("LINK_MAP ").Append(text).Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\t").Append("0x")
+                .Append(o.SingleValueByteSize.ToString("X"))
+                .Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\t").Append("0x0").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\t").Append("0").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\t").Append("0x0").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\t").Append("1").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\t").Append(HexCode((int)o.ByteSize, o.IsSigned)).Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\t").Append("0x0").Append(StaticClass.LineEnding);
+            // The display range uses BreakPoint2. PrepareMeasurement fills it from the computed
+            // limits when it is left at 0/0.
+            output.Append(sOffset).Append("\t").Append("\t").Append("DISPLAY 0 ")
+                .Append(FormatDouble(o.BreakPoint2Min, 'f'))
+                .Append(" ")
+                .Append(FormatDouble(o.BreakPoint2Max, 'f')).Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("/end IF_DATA").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("/end MEASUREMENT").Append(StaticClass.LineEnding);
+        }
+
+        /// <summary>
+        /// Writes the record as an ASCII string characteristic with a fixed 0..255 range. NUMBER
+        /// holds the byte size, which gives the string length.
+        /// </summary>
+        private void WriteCharacteristic(MapCurveRecord o)
+        {
+            var sOffset = ChangeIndent(0);
+            // Address-range membership here only decides between READ_WRITE and READ_ONLY. It does
+            // not redirect the record to a group as WriteMeasurement does.
+            var isWritable = IsInAddressRange(o.SingleValueByteSize, o.ByteSize);
+            output.Append(sOffset).Append("/begin CHARACTERISTIC ");
+            output.Append(o.FactoryName).Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\"").Append(o.Unit).Append("\"").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("ASCII").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("0x").Append(o.SingleValueByteSize.ToString("X")).Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("ValueStringRecordLayout").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("0").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("ASCII_COMPU_METHOD").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("0").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("255").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("EXTENDED_LIMITS").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("0").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("255").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("NUMBER ").Append(FormatPlain(o.ByteSize))
+                .Append(StaticClass.LineEnding);
+            // Both branches use the same refresh setting and differ only in the access keyword.
+            if (isWritable)
+            {
+                output.Append(sOffset).Append("\t").Append("MAX_REFRESH 6 1").Append(StaticClass.LineEnding);
+                output.Append(sOffset).Append("\t").Append("READ_WRITE").Append(StaticClass.LineEnding);
+            }
+            else
+            {
+                output.Append(sOffset).Append("\t").Append("MAX_REFRESH 6 1").Append(StaticClass.LineEnding);
+                output.Append(sOffset).Append("\t").Append("READ_ONLY").Append(StaticClass.LineEnding);
+            }
+            if (new Regex(StaticClass.graph_filter, RegexOptions.IgnoreCase).Match(o.Description).Success)
+            {
+                output.Append(sOffset).Append("\t").Append("DISPLAY_IDENTIFIER ").Append(o.Description)
+                    .Append(StaticClass.LineEnding);
+            }
+            output.Append(sOffset).Append("\t").Append("/begin IF_DATA ASAP1B_CCP").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\t").Append("DP_BLOB 0x0 0x").Append(o.SingleValueByteSize.ToString("X")).Append(" ").Append(FormatPlain(o.ByteSize))
+                .Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("/end IF_DATA").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("/begin IF_DATA CANAPE_EXT").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\t").Append("100").Append(StaticClass.LineEnding);
+            var text = o.FactoryName;
+            text = text.Replace("[", "._");
+            text = text.Replace("]", "_");
+            // The same bracket rewrite as in WriteMeasurement, so link-map names stay consistent
+            // across sections.
+            output.Append(sOffset).Append("\t").Append("\t").Append("LINK_MAP ").Append(text).Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\t").Append("0x")
+                .Append(o.SingleValueByteSize.ToString("X"))
+                .Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\t").Append("0x0").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\t").Append("0").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\t").Append("0x0").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\t").Append("1").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\t").Append(HexCode((int)o.ByteSize, o.IsSigned)).Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\t").Append("0x0").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("\t")
+                .Append("DISPLAY 0 0 255").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("\t").Append("/end IF_DATA").Append(StaticClass.LineEnding);
+            output.Append(sOffset).Append("/end CHARACTERISTIC").Append(StaticClass.LineEnding);
+        }
+
+        /// <summary>
+        /// Fills in scaling, limits and a byte-size based format before writing the measurement. A
+        /// missing scaling id adds a warning, counts one error and writes nothing. A scaling that
+        /// is not 1:1 is reported and counted, but the record is still written with that scaling.
+        /// </summary>
+        private void PrepareMeasurement(MapCurveRecord o)
+        {
+            if (!string.IsNullOrEmpty(o.Format3))
+            {
+                var key = new ScalingEntry {Id = o.Format3};
+                if (!scalingList.Scalings.ContainsKey(key.Id))
+                {
+                    warnings.Append("Var_ScalingID >").Append(o.Format3).Append("< not found!!! Variable name : ")
+                        .Append(o.FactoryName)
+                        .Append(StaticClass.LineEnding);
+                    errorCount++;
+                    return;
+                }
+
+                scalingList.Scalings.TryGetValue(key.Id, out var value);
+                // The 1:1 identity is Max 0, MaxEdit 1, Min 1 and MinEdit 0. Any other value is
+                // reported.
+                if ((value.Max != 0.0 || value.MaxEdit != 1.0 || value.Min != 1.0 ||
+                     value.MinEdit != 0.0))
+                {
+                    warnings.Append("Wrong calibration scaling Var_ScalingID >").Append(o.Format3)
+                        .Append("< for variable name : ")
+                        .Append(o.FactoryName).Append(", should be 1:1").Append(StaticClass.LineEnding);
+                    errorCount++;
+                }
+
+                o.MinValue = value.Min;
+                o.MaxValue = value.Max;
+                o.MinEditValue = value.MinEdit;
+                o.MaxEditValue = value.MaxEdit;
+            }
+            else
+            {
+                // Without a scaling id the record gets the identity scaling, the same values that
+                // the check above expects.
+                o.MinValue = 1;
+                o.MaxValue = 0;
+                o.MinEditValue = 0;
+                o.MaxEditValue = 1;
+            }
+
+            // The limits must be computed after the scaling fields are set, because they depend on
+            // them.
+            o.BreakPoint1Min = StaticClass.CalculateLimit((int)o.ByteSize, o.IsSigned, true, o.MinValue, o.MaxValue, o.MinEditValue, o.MaxEditValue);
+            o.BreakPoint1Max = StaticClass.CalculateLimit((int)o.ByteSize, o.IsSigned, false, o.MinValue, o.MaxValue, o.MinEditValue, o.MaxEditValue);
+            // Only a 0/0 pair counts as unset. Any other pair, even one with a single zero, is
+            // kept as given.
+            if (o.BreakPoint2Min == 0.0 && o.BreakPoint2Max == 0.0)
+            {
+                o.BreakPoint2Min = o.BreakPoint1Min;
+                o.BreakPoint2Max = o.BreakPoint1Max;
+            }
+
+            // The number of zeros grows with byte size. Sizes other than 1, 2, 4 and 8 keep their
+            // existing FormatString.
+            switch (o.ByteSize)
+            {
+                case 1:
+                    o.FormatString = "00.";
+                    break;
+                case 2:
+                    o.FormatString = "0000.";
+                    break;
+                case 4:
+                    o.FormatString = "000000000.";
+                    break;
+                case 8:
+                    o.FormatString = "0000000000000000000.";
+                    break;
+            }
+
+            WriteMeasurement(o);
+        }
+
+        /// <summary>
+        /// Address acts as a kind code here. 0 and 256 are written directly, 512, 768 and 1280 are
+        /// prepared first, and 1024 becomes a string characteristic.
+        /// </summary>
+        private void WriteMeasurements()
+        {
+            foreach (KeyValuePair<string, MapCurveRecord> keyValuePair in Measurements.Channels)
+            {
+                var value = keyValuePair.Value;
+                switch (value.Address)
+                {
+                    case 0:
+                    case 256:
+                        WriteMeasurement(value);
+                        break;
+                    case 512:
+                    case 768:
+                    case 1280:
+                        PrepareMeasurement(value);
+                        break;
+                    case 1024:
+                        WriteCharacteristic(value);
+                        break;
+                }
+
+                // A blank line follows every channel, including ones whose code matches no case
+                // and so produce no output.
+                output.Append(StaticClass.LineEnding);
+            }
+
+            output.Append(StaticClass.LineEnding);
+        }
+
+        private void WriteGroups()
+        {
+            foreach (KeyValuePair<string, AxisEntry> keyValuePair in Groups.Entries)
+            {
+                var entry = keyValuePair.Value;
+                // Timeout acts as a kind code. 1 is a plain group, 6 and 50 are axis groups, and
+                // other values are skipped without a blank line.
+                switch (entry.Timeout)
+                {
+                    case 1:
+                        WriteGroup(entry, false);
+                        output.Append(StaticClass.LineEnding);
+                        break;
+                    case 6:
+                    case 50:
+                        WriteAxisGroup(entry);
+                        output.Append(StaticClass.LineEnding);
+                        break;
+                }
+            }
+
+            output.Append(StaticClass.LineEnding);
+        }
+
+        /// <summary>
+        /// Copies the record field by field into an AxisEntry so it can be written through the
+        /// group writer. Address goes into Timeout and ByteSize into Access.
+        /// </summary>
+        private void WriteAsGroup(MapCurveRecord o)
+        {
+            var entry = new AxisEntry
+            {
+                Access = o.ByteSize,
+                Priority = o.SingleValueByteSize,
+                Timeout = o.Address,
+                IsEnabled = o.IsSigned,
+                IsRequired = o.IsEquiSpaced,
+                IsDefault = o.IsExportable,
+                Minimum = o.BreakPoint1Min,
+                Maximum = o.BreakPoint1Max,
+                Increment = o.BreakPoint2Min,
+                Tolerance = o.BreakPoint2Max,
+                ReferenceName = o.FactoryName,
+                Label = o.VariableName,
+                Symbol = o.Description,
+                Note = o.Unit,
+                Prefix = o.FormatString,
+                Suffix = o.Format3,
+                Version = o.ReferenceChannel
+            };
+            WriteGroup(entry, true);
+        }
+    }
+}

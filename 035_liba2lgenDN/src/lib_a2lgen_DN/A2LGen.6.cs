@@ -1,0 +1,489 @@
+using Ini;
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Text;
+using System.Text.RegularExpressions;
+
+namespace lib_a2lgen_DN
+{
+    public partial class A2LGen
+    {
+        private readonly List<String> tableNames;
+        private CalibrationScalingList scalingList;
+        private Calibration.SharedAxes.MapCollection sharedAxes;
+        private StringBuilder output;
+        private StringBuilder warnings;
+
+        /// <summary>
+        /// This counts every logged problem: missing scalings, missing shared axes and out-of-range
+        /// monotonicity codes.
+        /// </summary>
+        private int errorCount = 0;
+
+        /// <summary>
+        /// Writes one MAP characteristic with two shared axes. It emits a conversion method named
+        /// "&lt;Name&gt;.val.CONV" and then the characteristic, which refers to that method by
+        /// name. Each missing scaling or axis and each bad monotonicity value adds a line to
+        /// warnings and increments errorCount.
+        /// </summary>
+        private void WriteCharacteristic2(CalibrationMapRecord p)
+        {
+            String s1 = "";
+            String Comment;
+            String INDENT = ChangeIndent(0);
+
+            output.Append(INDENT)
+                .Append("/begin COMPU_METHOD ");
+
+            output.Append(p.Name)
+                .Append(".val.CONV \"Conversione valori\"")
+                .Append(StaticClass.ErrorLineEnd);
+
+            ScalingEntry conv = new ScalingEntry();
+            AxisRecord axis;
+
+            if (tableNames.Contains(p.RecordLayout))
+            {
+                Comment = "\"%3.0\"";
+                output.Append(INDENT).Append("\t")
+                    .Append("TAB_VERB ")
+                    .Append("\"").Append("%3.0").Append("\"").Append(" ")
+                    .Append("\"").Append("\"")
+                    .Append(StaticClass.ErrorLineEnd);
+
+                output.Append(INDENT).Append("\t")
+                    .Append("COMPU_TAB_REF ").Append(p.RecordLayout)
+                    .Append(StaticClass.ErrorLineEnd);
+
+                // A layout listed in tableNames gets a verbal table conversion that points to the
+                // table with the same name, and Comment becomes the quoted "%3.0". The same
+                // Comment string is later reused as the characteristic's FORMAT.
+                conv.MethodName = p.RecordLayout;
+                scalingList.ScalingsById.TryGetValue(conv.MethodName, out ScalingEntry c);
+                c.Min = 1.0;
+                c.Max = 0.0;
+                c.MinEdit = 0.0;
+                c.MaxEdit = 1.0;
+            }
+            else
+            {
+                // Comment holds the formatted conversion here and is written again after FORMAT
+                // further down, so both lines always carry the same text.
+                Comment = Format(p.Conversion);
+                output.Append(INDENT).Append("\t")
+                  .Append("RAT_FUNC ")
+                  .Append(Comment).Append(StaticClass.ErrorLineEnd);
+
+                output.Append(INDENT).Append("\t")
+                    .Append("\"").Append(p.LongIdentifier).Append("\"")
+                    .Append(StaticClass.ErrorLineEnd);
+                    
+                output.Append(INDENT).Append("\t")
+                   .Append("COEFFS")
+                   .Append(StaticClass.ErrorLineEnd);
+
+                output.Append(INDENT).Append("\t")
+                    .Append("0")
+                    .Append(StaticClass.ErrorLineEnd);
+
+                conv.MethodName = p.RecordLayout;
+
+                if (!scalingList.ScalingsById.ContainsKey(conv.MethodName))
+                {
+                    warnings.Append("Var_ScalingID >").Append(p.RecordLayout).Append("< not found!!! Variable name : ").Append(p.Name).Append(StaticClass.ErrorLineEnd);
+                    errorCount++;
+
+                    // This return comes after "/begin COMPU_METHOD" and the method body are
+                    // written but before the matching "/end COMPU_METHOD". Nothing more is written
+                    // for this record.
+                    return;
+                }
+
+                ScalingEntry cs = scalingList.ScalingsById[conv.MethodName];
+
+                // The coefficient lines follow COEFFS and a leading 0 in this order: -MaxEdit,
+                // Max, 0, MinEdit, -Min. For MaxEdit=10, Max=2, MinEdit=0 and Min=1 they carry
+                // -10, 2, 0, 0 and -1, formatted by FormatDouble. Swapping any two lines changes
+                // the conversion that tools read.
+                output.Append(INDENT).Append("\t")
+                   .Append(FormatDouble(-1.0 * cs.MaxEdit, 'f'))
+                   .Append(StaticClass.ErrorLineEnd);
+
+                output.Append(INDENT).Append("\t")
+                   .Append(FormatDouble(cs.Max, 'f'))
+                   .Append(StaticClass.ErrorLineEnd);
+
+                output.Append(INDENT).Append("\t")
+                  .Append("0")
+                  .Append(StaticClass.ErrorLineEnd);
+
+                output.Append(INDENT).Append("\t")
+                  .Append(FormatDouble(cs.MinEdit, 'f'))
+                  .Append(StaticClass.ErrorLineEnd);
+
+                output.Append(INDENT).Append("\t")
+                 .Append(FormatDouble(-1.0 * cs.Min, 'f'))
+                 .Append(StaticClass.ErrorLineEnd);
+            }
+
+            output.Append(INDENT)
+             .Append("/end COMPU_METHOD")
+             .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT)
+                .Append("/begin CHARACTERISTIC ");
+
+            output.Append(p.Name)
+                .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t")
+                .Append("\"").Append(p.Format2).Append("\"")
+                .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t")
+                .Append("MAP")
+                .Append(StaticClass.ErrorLineEnd);
+
+            // p.Length is written in hex without padding, for example 0x40 for 64. The same value
+            // appears again in DP_BLOB and in the CANAPE_EXT block, and all three must agree.
+            output.Append(INDENT).Append("\t")
+                .Append("0x").Append(p.Length.ToString("X"))
+                .Append(StaticClass.ErrorLineEnd);
+
+            // Only Flags 63 and 65 select a record layout. Any other value leaves s1 empty, which
+            // produces a blank layout line. ReadOnly picks the signed variant.
+            if (p.Flags == 63u)
+            {
+                s1 = p.IsReadOnly ? "Map_SignedByte_Com_Ax" : "Map_Byte_Com_Ax";
+            }
+            else if (p.Flags == 65u)
+            {
+                s1 = p.IsReadOnly ? "Map_SignedWord_Com_Ax" : "Map_Word_Com_Ax";
+            }
+
+            output.Append(INDENT).Append("\t")
+              .Append(s1)
+              .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t")
+                .Append("0")
+                .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t")
+                .Append(p.Name)
+                .Append(".val.CONV")
+                .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t")
+                .Append(FormatDouble(p.Resolution, 'f'))
+                .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t")
+                .Append(FormatDouble(p.Factor, 'f'))
+                .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t")
+                .Append("EXTENDED_LIMITS")
+                .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t")
+                .Append(FormatDouble(p.LowerLimit, 'f'))
+                .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t")
+               .Append(FormatDouble(p.UpperLimit, 'f'))
+               .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t")
+                .Append("FORMAT ").Append(Comment)
+                .Append(StaticClass.ErrorLineEnd);
+
+            // DISPLAY_IDENTIFIER is written only when Unit matches REGEX_IDENTIFIER, ignoring
+            // case. Otherwise the line is left out.
+            if (Regex.Match(p.Unit, StaticClass.REGEX_IDENTIFIER, RegexOptions.IgnoreCase).Success)
+            {
+                output.Append(INDENT).Append("\t")
+                .Append("DISPLAY_IDENTIFIER ").Append(p.Unit)
+                .Append(StaticClass.ErrorLineEnd);
+            }
+            
+            // loc is reused for both axes. It holds XAxisName for the first lookup and p.Tag for
+            // the second, and each lookup must succeed before its AXIS_DESCR block is opened.
+            AxisRecord loc = new AxisRecord();
+
+            loc.FactoryName = p.XAxisName;
+
+            if (!sharedAxes.SharedAxes.ContainsKey(loc.FactoryName))
+            {
+                warnings.Append("Shared Axis >").Append(p.XAxisName).Append("< not found!!!").Append(StaticClass.ErrorLineEnd);
+                errorCount++;
+
+                // Returning here means neither axis is written, along with the IF_DATA blocks and
+                // "/end CHARACTERISTIC".
+                return;
+            }
+
+            axis = sharedAxes.SharedAxes[loc.FactoryName];
+
+            output.Append(INDENT).Append("\t")
+                .Append("/begin AXIS_DESCR /* bkp */")
+                .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t").Append("\t")
+               .Append("COM_AXIS")
+               .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t").Append("\t")
+                 .Append("NO_INPUT_QUANTITY")
+                 .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t").Append("\t")
+             .Append(axis.FactoryName).Append(".bkp.CONV")
+             .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t").Append("\t")
+             .Append(axis.BreakPointCount)
+             .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t").Append("\t")
+              .Append(FormatDouble(axis.InputUpperLimit, 'f'))
+              .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t").Append("\t")
+              .Append(FormatDouble(axis.MaxEditValue, 'f'))
+              .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t").Append("\t")
+             .Append("AXIS_PTS_REF ").Append(axis.FactoryName)
+             .Append(StaticClass.ErrorLineEnd);
+
+            // The monotonicity codes 1 to 4 map to keywords. A code of 0 quietly omits MONOTONY,
+            // and any other code is logged and counted while the axis block is still closed
+            // normally. s1 is overwritten at this point, so the layout name chosen earlier is no
+            // longer held.
+            switch (axis.Monotonicity)
+            {
+                case 1:
+                    s1 = "MON_INCREASE";
+                    break;
+
+                case 2:
+                    s1 = "MON_DECREASE";
+                    break;
+
+                case 3:
+                    s1 = "STRICT_INCREASE";
+                    break;
+
+                case 4:
+                    s1 = "STRICT_DECREASE";
+                    break;
+
+                default:
+                    s1 = "";
+                    break;
+            }
+
+            if (!String.IsNullOrEmpty(s1))
+            {
+                output.Append(INDENT).Append("\t").Append("\t")
+                 .Append("MONOTONY ").Append(s1)
+                 .Append(StaticClass.ErrorLineEnd);
+            }
+            else if (axis.Monotonicity != 0)
+            {
+                // The same message text is used for both axes, so only the FactoryName tells them
+                // apart in warnings.
+                warnings.Append("BreakPoint1_Monotonicity out of range! Variable name : ").Append(axis.FactoryName)
+                    .Append(StaticClass.ErrorLineEnd);
+
+                errorCount++;
+            }
+
+            output.Append(INDENT).Append("\t")
+               .Append("/end AXIS_DESCR")
+               .Append(StaticClass.ErrorLineEnd);
+
+            // The second axis is looked up by p.Tag rather than by a separate Y-axis name.
+            loc.FactoryName = p.Tag;
+            if (!sharedAxes.SharedAxes.ContainsKey(loc.FactoryName))
+            {
+                warnings.Append("Shared Axis >").Append(p.Tag).Append("< not found!!!").Append(StaticClass.ErrorLineEnd);
+                errorCount++;
+
+                // At this point the first AXIS_DESCR has already been written and closed.
+                return;
+            }
+            axis = sharedAxes.SharedAxes[loc.FactoryName];
+
+            output.Append(INDENT).Append("\t")
+              .Append("/begin AXIS_DESCR /* bkp */")
+              .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t").Append("\t")
+               .Append("COM_AXIS")
+               .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t").Append("\t")
+                 .Append("NO_INPUT_QUANTITY")
+                 .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t").Append("\t")
+                .Append(axis.FactoryName).Append(".bkp.CONV")
+                .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t").Append("\t")
+             .Append(axis.BreakPointCount)
+             .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t").Append("\t")
+              .Append(FormatDouble(axis.InputUpperLimit, 'f'))
+              .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t").Append("\t")
+              .Append(FormatDouble(axis.MaxEditValue, 'f'))
+              .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t").Append("\t")
+             .Append("AXIS_PTS_REF ").Append(axis.FactoryName)
+             .Append(StaticClass.ErrorLineEnd);
+
+            // The monotonicity rules here are the same as for the first axis. A code of 0 omits
+            // the line, codes 1 to 4 map to keywords, and any other code is logged.
+            switch (axis.Monotonicity)
+            {
+                case 1:
+                    s1 = "MON_INCREASE";
+                    break;
+
+                case 2:
+                    s1 = "MON_DECREASE";
+                    break;
+
+                case 3:
+                    s1 = "STRICT_INCREASE";
+                    break;
+
+                case 4:
+                    s1 = "STRICT_DECREASE";
+                    break;
+
+                default:
+                    s1 = "";
+                    break;
+            }
+
+            if (!String.IsNullOrEmpty(s1))
+            {
+                output.Append(INDENT).Append("\t").Append("\t")
+                 .Append("MONOTONY ").Append(s1)
+                 .Append(StaticClass.ErrorLineEnd);
+            }
+            else if (axis.Monotonicity != 0)
+            {
+                warnings.Append("BreakPoint1_Monotonicity out of range! Variable name : ").Append(axis.FactoryName)
+                    .Append(StaticClass.ErrorLineEnd);
+
+                errorCount++;
+            }
+
+            output.Append(INDENT).Append("\t")
+              .Append("/end AXIS_DESCR")
+              .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t")
+              .Append("/begin IF_DATA ASAP1B_CCP")
+              .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t").Append("\t")
+                .Append("DP_BLOB 0x0 0x").Append(p.Length.ToString("X")).Append(" ").Append(FormatPlain(p.Address))
+                .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t")
+            .Append("/end IF_DATA")
+            .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t")
+             .Append("/begin IF_DATA CANAPE_EXT")
+             .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t").Append("\t")
+            .Append("100")
+            .Append(StaticClass.ErrorLineEnd);
+
+            // Brackets are rewritten for the link name, so "map[3]" becomes "map._3_". Only '['
+            // and ']' are changed.
+            String SUsedIdent = p.Name;
+
+            SUsedIdent = SUsedIdent.Replace("[", "._");
+            SUsedIdent = SUsedIdent.Replace("]", "_");
+
+            output.Append(INDENT).Append("\t").Append("\t")
+                .Append("LINK_MAP ").Append(SUsedIdent)
+                .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t").Append("\t")
+             .Append("0x").Append(p.Length.ToString("X"))
+             .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t").Append("\t")
+             .Append("0x0")
+             .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t").Append("\t")
+                .Append("0")
+                .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t").Append("\t")
+             .Append("0x0")
+             .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t").Append("\t")
+             .Append("1")
+             .Append(StaticClass.ErrorLineEnd);
+
+            // The address is cast to Int32 before HexCode, together with the ReadOnly flag.
+            output.Append(INDENT).Append("\t").Append("\t")
+              .Append(HexCode((Int32)p.Address, p.IsReadOnly))
+              .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t").Append("\t")
+             .Append("0x0")
+             .Append(StaticClass.ErrorLineEnd);
+
+            // These are the same Resolution and Factor values as the characteristic's own lines,
+            // which keeps the DISPLAY entry consistent with them.
+            output.Append(INDENT).Append("\t").Append("\t")
+             .Append("DISPLAY 0 ")
+             .Append(FormatDouble(p.Resolution, 'f')).Append(" ")
+             .Append(FormatDouble(p.Factor, 'f'))
+             .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT).Append("\t")
+               .Append("/end IF_DATA")
+               .Append(StaticClass.ErrorLineEnd);
+
+            output.Append(INDENT)
+               .Append("/end CHARACTERISTIC")
+               .Append(StaticClass.ErrorLineEnd);
+        }
+
+        /// <summary>
+        /// Writes every shared axis in dictionary enumeration order. Each axis is followed by a
+        /// blank line, and one more blank line ends the section. An empty collection writes only
+        /// that final line.
+        /// </summary>
+        private void WriteSharedAxes()
+        {
+            foreach (KeyValuePair<string, AxisRecord> item in sharedAxes.SharedAxes)
+            {
+                AxisRecord ap = item.Value;
+                WriteAxisPts(ap);
+                output.Append(StaticClass.ErrorLineEnd);
+            }
+
+            output.Append(StaticClass.ErrorLineEnd);
+        }
+    }
+}
