@@ -7,6 +7,12 @@ namespace ValnoTix
 {
     public static class ObjectUtilities
     {
+        /// <summary>Sets the grid's protected DoubleBuffered property.</summary>
+        public static void DoubleBuffered(this DataGridView grid, bool setting)
+        {
+            typeof(DataGridView).InvokeMember("DoubleBuffered", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.SetProperty, null, grid, new object[] { setting });
+        }
+
         /// <summary>
         /// returns a string containing the object type and all of its property values, each one a new line
         /// </summary>

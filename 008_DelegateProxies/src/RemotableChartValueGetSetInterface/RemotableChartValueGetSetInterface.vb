@@ -1,5 +1,5 @@
 Namespace RemotableChartValueGetSetInterface
-Public Interface RemotableChartValueGetSetInterface
+Public Interface IRemotableChartValueGetSetInterface
 
     ''' <summary>
     ''' Value is ByRef, so the value read comes back alongside the Boolean result.
