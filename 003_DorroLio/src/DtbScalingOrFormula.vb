@@ -1,3 +1,4 @@
+Namespace Global.DorroLio
 ''' <summary>
 ''' Holds the formula and scaling settings for one entry. Clone gives each copy its own
 ''' ScaleConverter, so changing the scaling on a copy leaves the original alone.
@@ -43,3 +44,4 @@ Public Class DtbScalingOrFormula
     End Function 'ICloneable.Clone 
 
 End Class
+End Namespace

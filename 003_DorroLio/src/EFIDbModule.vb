@@ -2,6 +2,7 @@ Imports System.IO
 Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
 Imports GallaNor
+Namespace Global.DorroLio
 
 ''' <summary>
 ''' Shared helpers for the protected settings databases, data-set loading and grid binding, file
@@ -2122,3 +2123,4 @@ fatal:
     End Structure
 
 End Module
+End Namespace

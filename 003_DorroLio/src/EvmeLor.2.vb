@@ -1,3 +1,4 @@
+Namespace Global.DorroLio
 #Region "Imports"
 
 Imports System.Drawing
@@ -1336,3 +1337,4 @@ Partial Public Class EvmeLor
 End Class
 
 #End Region
+End Namespace

@@ -3,6 +3,7 @@ Imports System.Data.OleDb, System.IO
 Imports GallaNor.EvneZa
 Imports GallaNor.FileModule
 Imports GallaNor.StringModule
+Namespace Global.DorroLio
 
 
 Partial Public Class EvmeLor
@@ -665,3 +666,4 @@ Partial Public Class EvmeLor
 #End Region
 
 End Class
+End Namespace

@@ -7,6 +7,7 @@ Imports GallaNor.StringModule
 Imports GallaNor.FileModule
 Imports GallaNor.RegistryUtilityModule
 Imports GallaNor.EvneZa
+Namespace Global.DorroLio
 
 Partial Public Class EvmeLor
     Implements IDisposable
@@ -713,3 +714,4 @@ Partial Public Class EvmeLor
     End Function
 
 End Class
+End Namespace

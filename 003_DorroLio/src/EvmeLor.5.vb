@@ -2,6 +2,7 @@ Imports RemoteDeviceManagementInterface
 Imports GallaNor
 Imports System.IO
 Imports System.Windows.Forms
+Namespace Global.DorroLio
 
 Partial Public Class EvmeLor
     Implements IDisposable
@@ -414,3 +415,4 @@ Partial Public Class EvmeLor
 #End Region
 
 End Class
+End Namespace

@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Windows.Forms
 Imports GallaNor
+Namespace Global.DorroLio
 
 Partial Public Class EvmeLor
 
@@ -182,3 +183,4 @@ Partial Public Class EvmeLor
 #End Region
 
 End Class
+End Namespace

@@ -6,6 +6,7 @@ Imports GallaNor
 Imports ECTSCLibrary2.ClassDirectory
 Imports ECTSCLibrary2.VersionModule
 Imports ECTSCLibrary2.UIDModule
+Namespace Global.DorroLio
 
 Partial Public Class EvmeLor
     Implements IDisposable
@@ -624,3 +625,4 @@ Partial Public Class EvmeLor
     End Sub
 
 End Class
+End Namespace

@@ -1,6 +1,7 @@
 Imports System.IO
 Imports GallaNor
 Imports RemoteDeviceManagementInterface
+Namespace Global.DorroLio
 
 Partial Public Class EvmeLor
     Implements IDisposable
@@ -833,3 +834,4 @@ Partial Public Class EvmeLor
 #End Region
 
 End Class
+End Namespace

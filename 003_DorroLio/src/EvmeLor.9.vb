@@ -7,6 +7,7 @@ Imports GallaNor.GraphicUtilityModule
 Imports DorroLio.DataSetUtilityModule
 Imports RemoteDeviceManagementInterface
 Imports System.Data.SqlClient
+Namespace Global.DorroLio
 
 Partial Public Class EvmeLor
     Implements IDisposable
@@ -397,3 +398,4 @@ Partial Public Class EvmeLor
         Return NewScalingID.ToUpper
     End Function
 End Class
+End Namespace

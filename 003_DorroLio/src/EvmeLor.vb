@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Windows.Forms
 Imports GallaNor
+Namespace Global.DorroLio
 
 <System.Runtime.InteropServices.ComVisible(False)>
 Partial Public Class EvmeLor
@@ -364,3 +365,4 @@ Partial Public Class EvmeLor
 
 
 End Class
+End Namespace

@@ -4,6 +4,7 @@ Imports GallaNor.FileModule
 Imports GallaNor.StringModule
 Imports GallaNor.ProcessAndWindowModule
 Imports GallaNor.EvneZa
+Namespace Global.DorroLio
 
 Partial Public Class EvmeLor : Implements IDisposable
 
@@ -632,3 +633,4 @@ fine5:
 
 #End Region
 End Class
+End Namespace

@@ -1,3 +1,4 @@
+Namespace Global.DorroLio
 Public Class SharedConstants
     Public Const MEMOTS As Byte = 0
     Public Const ELFTS As Byte = 2
@@ -35,3 +36,4 @@ Public Class SharedConstants
 
     End Sub
 End Class
+End Namespace

@@ -1,4 +1,5 @@
 Imports GallaNor.StringModule
+Namespace Global.DorroLio
 
 Public Module ZenbeDor
 
@@ -298,3 +299,4 @@ Public Module ZenbeDor
 #End Region
 
 End Module
+End Namespace

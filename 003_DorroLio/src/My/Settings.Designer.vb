@@ -1,5 +1,6 @@
 Option Strict On
 Option Explicit On
+Namespace Global.DorroLio
 
 
 Namespace My
@@ -32,4 +33,5 @@ Namespace My
             End Get
         End Property
     End Module
+End Namespace
 End Namespace

@@ -1,5 +1,6 @@
 Option Strict On
 Option Explicit On
+Namespace Global.DorroLio
 
 
 Namespace My.Resources
@@ -79,4 +80,5 @@ Namespace My.Resources
             End Get
         End Property
     End Module
+End Namespace
 End Namespace

@@ -8,6 +8,7 @@ Imports ecs = GallaNor.BriraLix
 Imports fi = GallaNor.FileModule
 Imports xe = GallaNor.EvneZa
 Imports strmod = GallaNor.StringModule
+Namespace Global.DorroLio
 
 Public Class XMLClass
     Implements IDisposable
@@ -940,3 +941,4 @@ Public Class XMLClass
     End Sub
 
 End Class
+End Namespace
