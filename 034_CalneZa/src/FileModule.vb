@@ -158,6 +158,62 @@ Public Module FileModule
         IsValidFileNameOrPath = True
     End Function
 
+    Public Function FilenameIsAValidWindowsFileName(ByVal fileName As String) As Boolean
+        If fileName Is Nothing Then Return False
+        ' Determines if there are bad characters in the name.
+        Try
+
+            ' An empty string has no characters to intersect and is accepted.
+            Return Not fileName.Intersect(System.IO.Path.GetInvalidFileNameChars()).Any()
+
+        Catch
+            Return False
+        End Try
+
+
+    End Function
+    Public Function DisplayContainerNameIsOK(ByVal fileName As String) As Boolean
+        If fileName Is Nothing Then Return False
+
+        If StringModule.caratteri_proibiti(fileName, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890 -_") Then Return False
+
+        Try
+
+            Return Not fileName.Intersect(System.IO.Path.GetInvalidFileNameChars()).Any()
+
+        Catch
+            Return False
+        End Try
+
+    End Function
+    Public Function ProfileNameIsOK(ByVal fileName As String) As Boolean
+        If fileName Is Nothing Then Return False
+
+        If StringModule.caratteri_proibiti(fileName, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890 -_") Then Return False
+
+        Try
+
+            Return Not fileName.Intersect(System.IO.Path.GetInvalidFileNameChars()).Any()
+
+        Catch
+            Return False
+        End Try
+
+    End Function
+    Public Function TabNameIsOK(ByVal fileName As String) As Boolean
+        If fileName Is Nothing Then Return False
+
+        If StringModule.caratteri_proibiti(fileName, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890 -_") Then Return False
+
+        Try
+
+            Return Not fileName.Intersect(System.IO.Path.GetInvalidFileNameChars()).Any()
+
+        Catch
+            Return False
+        End Try
+
+    End Function
     ''' <summary>
     ''' Opening with FileShare.None fails while any other handle is open on the file. Every failure,
     ''' including a missing file or denied access, is reported as in use.

@@ -185,6 +185,13 @@ Public Module RegistryUtilityModule
         End If
         Return ReturnValue
     End Function
+    ''' <summary>
+    ''' The form most callers use: a leading flag (always False there) before the name. A read never
+    ''' writes, so the flag changes nothing.
+    ''' </summary>
+    Public Function GetJalriRiaSettingRegistryValue(ByVal writable As Boolean, ByVal ValueName As String, Optional ByVal Defaultvalue As Object = Nothing) As Object
+        Return GetJalriRiaSettingRegistryValue(ValueName, Defaultvalue)
+    End Function
     Public Sub SetJalriRiaSettingRegistryValue(ByVal ValueName As String, ByVal Value As Object)
         If GetKey32("HKEY_CURRENT_USER\Software\ELVENO Technology Srl\ECUCommClient\ECTSettings", True) Is Nothing Then 'crea directory
             Registry.CurrentUser.CreateSubKey(Replace("HKEY_CURRENT_USER\Software\ELVENO Technology Srl\ECUCommClient", "HKEY_CURRENT_USER\", "") & "\ECTSettings")

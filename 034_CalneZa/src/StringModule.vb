@@ -171,7 +171,7 @@ Public Module StringModule
     ''' <param name="STRINGA_IN"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function PULISCI_STRINGA(ByVal STRINGA_IN As String) As String
+    Public Function PULISCI_STRINGA(ByVal STRINGA_IN As String, Optional ByVal Riservato As Boolean = False) As String
         Dim I As Integer 'indice
         Dim STRINGA_OUT As String = ""  'stringa di lavoro
         Dim CHIAVE As String = ""
@@ -1147,29 +1147,6 @@ Public Module StringModule
         Return Strings.Format(expression, format)
     End Function
 
-    ''' <summary>
-    ''' Keeps characters found in Local_Goodkey (case-sensitive) and puts Replacement in place of
-    ''' the others; the default drops them. An empty Local_Goodkey returns the input unchanged.
-    ''' </summary>
-    Public Function MASCHERA_INPUT_STRINGA_CUSTOM(ByVal INPUT_STRING As String, ByVal Local_Goodkey As String, Optional ByVal Replacement As String = "") As String
-
-        Dim Index As Integer
-        Dim chiave As String
-        Dim NewString As New System.Text.StringBuilder("")
-        If Local_Goodkey IsNot "" Then
-            For Index = 0 To INPUT_STRING.Length - 1
-                chiave = INPUT_STRING.Substring(Index, 1)
-                If Local_Goodkey.Contains(chiave) Then
-                    NewString.Append(chiave)
-                Else
-                    NewString.Append(Replacement)
-                End If
-            Next
-            Return NewString.ToString
-        Else
-            Return INPUT_STRING
-        End If
-    End Function
 
     Public Function StringToInt32(ByVal stringa As String) As Integer
         If stringa = "" Then Return 0
