@@ -24,6 +24,7 @@ Namespace RemoteDeviceManagementTypeLib
 Public Class RemoteDeviceManagementTypeLibClass
     Inherits MarshalByRefObject
     Implements IRemoteDeviceManagementInterface
+    Implements RemotableChartValueGetSetInterface.IRemotableChartValueGetSetInterface
 #Region "Dichiarazione variabili private"
     Private _skipCommunicationCheck As Boolean                                  ' Flag per indicare se saltare il controllo e il colloquio con il Server
     Private _serverEnable As Boolean
@@ -115,7 +116,7 @@ Public Class RemoteDeviceManagementTypeLibClass
         db = New DataSet
         WaitForLock(XMLFileName, 0)
         ' On a cache hit the dataset and its stored date are returned without touching the disk.
-        If _datasetCache.GetDataset(XMLFileName, db, XMLFileDate) Then
+        If _datasetCache.GetDataset(XMLFileName, db, XMLFileDate, 0) Then
             Ritorno = True
         Else
             Try
@@ -309,7 +310,7 @@ Public Class RemoteDeviceManagementTypeLibClass
         Return Ritorno
     End Function
     Public Function Version() As Long _
-           Implements IRemoteDeviceManagementInterface.Version
+           Implements IRemoteDeviceManagementInterface.Version, RemotableChartValueGetSetInterface.IRemotableChartValueGetSetInterface.Version
         Return _version
     End Function
     Public Property ServerEnable() As Boolean _
@@ -323,7 +324,7 @@ Public Class RemoteDeviceManagementTypeLibClass
     End Property
 
     Public Property SkipCommunicationCheck() As Boolean _
-        Implements IRemoteDeviceManagementInterface.SkipCommunicationCheck
+        Implements IRemoteDeviceManagementInterface.SkipCommunicationCheck, RemotableChartValueGetSetInterface.IRemotableChartValueGetSetInterface.SkipCommunicationCheck
         Get
             Return (_skipCommunicationCheck)
         End Get
@@ -335,7 +336,7 @@ Public Class RemoteDeviceManagementTypeLibClass
     ''' Called from the constructor, and it resets shared module state. Calling it again clears
     ''' every device map and creates a new XMLClass.
     ''' </summary>
-    Sub InitLibraries() Implements IRemoteDeviceManagementInterface.InitLibraries
+    Sub InitLibraries()
         'cartella dell'applicazione
         AppDirectory = My.Application.Info.DirectoryPath
         ' dizionario che mappa DeviceName - DeviceMapClass per identificare ad un livello più globale, le variabili condivise fra i device Xi, In , Bios
@@ -345,6 +346,42 @@ Public Class RemoteDeviceManagementTypeLibClass
         SharedState.XmlAccess = New XMLClass()
 
     End Sub
+
+    ' The charting tools' values, one row per device, symbol and channel, shared by every client.
+    Private Function ChartRow(DeviceName As String, IDSymbol As String, ChannelName As String) As DataRow
+        For Each r As DataRow In _chartingValues.Tables("ValueList").Rows
+            If CStr(r("DeviceName")) = DeviceName AndAlso CStr(r("IDSymbol")) = IDSymbol AndAlso CStr(r("ChannelFactoryName")) = ChannelName Then Return r
+        Next
+        Return Nothing
+    End Function
+    Public Function GetChartingToolChannelValue(DeviceName As String, IDSymbol As String, ChannelName As String, ByRef Value As Double) As Boolean _
+        Implements RemotableChartValueGetSetInterface.IRemotableChartValueGetSetInterface.GetChartingToolChannelValue
+        SyncLock _chartingValues
+            Dim r As DataRow = ChartRow(DeviceName, IDSymbol, ChannelName)
+            If r Is Nothing Then Return False
+            Value = CDbl(r("Value"))
+            Return True
+        End SyncLock
+    End Function
+    Public Function SetChartingToolChannelValue(DeviceName As String, IDSymbol As String, ChannelName As String, Value As Double) As Boolean _
+        Implements RemotableChartValueGetSetInterface.IRemotableChartValueGetSetInterface.SetChartingToolChannelValue
+        SyncLock _chartingValues
+            Dim r As DataRow = ChartRow(DeviceName, IDSymbol, ChannelName)
+            If r Is Nothing Then
+                r = _chartingValues.Tables("ValueList").Rows.Add(DeviceName, IDSymbol, ChannelName, Value)
+            Else
+                r("Value") = Value
+            End If
+            Return True
+        End SyncLock
+    End Function
+    Public Function ClearChartingToolChannelValues() As Boolean _
+        Implements RemotableChartValueGetSetInterface.IRemotableChartValueGetSetInterface.ClearChartingToolChannelValues
+        SyncLock _chartingValues
+            _chartingValues.Tables("ValueList").Clear()
+        End SyncLock
+        Return True
+    End Function
 
 End Class
 End Namespace

@@ -107,7 +107,7 @@ Partial Module StartupModule
     ''' </summary>
     Public ServerNodes As List(Of RenveRix.ECTServerNode)
     Public DeviceScanner As RenveRix.ECTScanForDevice
-    Public RemoteManagerStarter As Hook.RemoteDeviceManagementStartStopClass
+    Public RemoteManagerStarter As RemoteDeviceManagementStartStop.RemoteDeviceManagementStartStopClass
     Public RemoteManager As RemotableInterfaceLib.RemoteDeviceManagementInterface
     Public ElfReader As IxdeLio.ElfClass
     Public ElfPath As String

@@ -85,7 +85,7 @@ Namespace AppRoot
 		Public ServerNodes As List(Of ECTServerNode)
 		Public DeviceScanner As ECTScanForDevice
 		Public SharedData As EvmeLor
-		Public RemoteDeviceStartStop As Hook.RemoteDeviceManagementStartStopClass
+		Public RemoteDeviceStartStop As RemoteDeviceManagementStartStop.RemoteDeviceManagementStartStopClass
 		Public RemoteDeviceManagement As RemotableInterfaceLib.RemoteDeviceManagementInterface
 		Public Calibration As CalibrationModifier
 		#End Region
