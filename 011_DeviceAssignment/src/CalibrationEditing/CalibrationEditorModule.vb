@@ -353,7 +353,7 @@ Namespace CalibrationEditing
             undoIndex = 2
             redoIndex = 3
             If DirectCast(My.Forms.MainMenuForm.CalibrationsBeingEdited.DropDownItems(itemIndex), ToolStripMenuItem).DropDownItems.Count = 0 Then
-                CType(My.Forms.MainMenuForm.CalibrationsBeingEdited.DropDownItems(itemIndex), ToolStripMenuItem).DropDownItems.Add(Resources2.LanguageHelper.GetFormString("MainMenuForm", "BARMENU_SAVECALIBRATION", Nothing))
+                CType(My.Forms.MainMenuForm.CalibrationsBeingEdited.DropDownItems(itemIndex), ToolStripMenuItem).DropDownItems.Add(Resources2.LanguageHelper.GetMenuText("MainMenuForm", "BARMENU_SAVECALIBRATION", Nothing))
 
                 CType(My.Forms.MainMenuForm.CalibrationsBeingEdited.DropDownItems(itemIndex), ToolStripMenuItem).DropDownItems.Item(saveIndex).Tag = session.GetKey()
                 CType(My.Forms.MainMenuForm.CalibrationsBeingEdited.DropDownItems(itemIndex), ToolStripMenuItem).DropDownItems.Item(saveIndex).Visible = Preferences.Options.EditMenuVisible
@@ -601,7 +601,7 @@ Namespace CalibrationEditing
                 ' An unresolved base address shows message 32 and refuses the write.
                 If Not baseAddress.IsOK Then
                     Dim noParams(-1) As String
-                    MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MessagesData, Resources2.LanguageHelper.LanguageData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 32, noParams)
+                    MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 32, noParams)
                     Return False
                 Else
                     mapRows = containerDataSet.Tables("MemoryMap").Select("CalibrationType = " & Trim(Str(calibrationType)))
@@ -636,7 +636,7 @@ Namespace CalibrationEditing
             If mapFilename = "" Then Return good5KWGNp3m
             If itemId = 0 Then itemId = 1
             Dim out_pswd_forced As Boolean = False
-            If MainMenuStartup.CalibrationEditor.Check_Parola_Tabelle(CType(My.Forms.MainMenuForm, Form).Text, True, MainMenuStartup.ServerNodes(0).ECTCommObj, deviceKey, mapAddress.ReadOnlyAddressValue, CShort(itemId), Resources2.LanguageHelper.LanguageData, MainMenuStartup.ProductName, settaParolaDispositivo, out_pswd_value, out_pswd_forced) Then
+            If MainMenuStartup.CalibrationEditor.Check_Parola_Tabelle(CType(My.Forms.MainMenuForm, Form).Text, True, MainMenuStartup.ServerNodes(0).ECTCommObj, deviceKey, mapAddress.ReadOnlyAddressValue, CShort(itemId), Resources2.LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, settaParolaDispositivo, out_pswd_value, out_pswd_forced) Then
                 good5KWGNp3m = MainMenuStartup.ServerNodes(0).ECTCommObj.ApriMappa(deviceKey, mapFilename, itemId, True)
                 If out_pswd_forced = True Then
                     ProcessAndWindowModule.CalibrationPasswordHasChanged(calibrationType, itemId, WindowStateNotifier.WindowNotifier.GetMainMenuManagerName())
@@ -673,14 +673,14 @@ Namespace CalibrationEditing
                     Dim messaggio(-1) As String
                     Dim result As MsgBoxResult
 
-                    result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MessagesData, Resources2.LanguageHelper.LanguageData, MainMenuStartup.ProductName, MsgBoxStyle.YesNo, 78, messaggio)
+                    result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.YesNo, 78, messaggio)
                     If result = MsgBoxResult.Yes Then
                         Dim resetControl As New TalvaLor.CtrlWinClass
                         ' forzamento indirizzo per indirizzo dinamico
                         resetControl.VarAddressAndSize.VarSource.FullAddressProperty(True) = MainMenuStartup.ServerNodes(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(True, deviceKey, "", "", CStr(FullDR_upload_leggibili_EDIT(0).Item(ColumnName)), variableSize)
 
                         If resetControl.VarAddressAndSize.VarSource.FullAddressProperty(True).IsOK = False Then
-                            MainMenuStartup.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(deviceKey, Resources2.LanguageHelper.LanguageData, MainMenuStartup.LanguageIndex, EvneZa.VoceDiDatabaseMenu(Resources2.LanguageHelper.LanguageData, "CommunicationErrorMessages", "DETAILED_ERROR_Reset_Address", MainMenuStartup.ProductName, Nothing), False)
+                            MainMenuStartup.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(deviceKey, Resources2.LanguageHelper.CommonMenuData, MainMenuStartup.LanguageIndex, EvneZa.VoceDiDatabaseMenu(Resources2.LanguageHelper.CommonMenuData, "CommunicationErrorMessages", "DETAILED_ERROR_Reset_Address", MainMenuStartup.ProductName, Nothing), False)
                         Else
                             resetControl.VarAddressAndSize.VarSource.VariableDesignedSize(True) = variableSize
                             resetControl.DbMisBasePuro_set(deviceKey)
@@ -698,10 +698,10 @@ Namespace CalibrationEditing
                             ' 128 = 144 (0x90); any other value shows message 77.
                             If BytesBuffer(2) = ECUNewValue_long + 128 Then
                                 Dim noParams(-1) As String
-                                result = MainMenuStartup.ShowMessageBox(ownerForm, Resources2.LanguageHelper.LanguageData, Resources2.LanguageHelper.LanguageData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 76, noParams)
+                                result = MainMenuStartup.ShowMessageBox(ownerForm, Resources2.LanguageHelper.CommonMenuData, Resources2.LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 76, noParams)
                             Else
                                 Dim noParams(-1) As String
-                                result = MainMenuStartup.ShowMessageBox(ownerForm, Resources2.LanguageHelper.LanguageData, Resources2.LanguageHelper.LanguageData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 77, noParams)
+                                result = MainMenuStartup.ShowMessageBox(ownerForm, Resources2.LanguageHelper.CommonMenuData, Resources2.LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 77, noParams)
                             End If
                             ' The value is reset to 0 even after a failed check, so the address is
                             ' not left at 0x10.
@@ -846,7 +846,7 @@ Namespace CalibrationEditing
             Do
                 If Len(str02) > size Then str02 = Left(str02, size)
 
-                str02 = Trim(MainMenuStartup.ShowInputBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MessagesData, Resources2.LanguageHelper.LanguageData, MainMenuStartup.ProductName, 4, New String() {" 1->" & Trim(Str(size))}, str02, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890 -_", dcYSevq0vh, False))
+                str02 = Trim(MainMenuStartup.ShowInputBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, 4, New String() {" 1->" & Trim(Str(size))}, str02, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890 -_", dcYSevq0vh, False))
                 ' And binds more tightly than Or. The loop ends on a valid Windows file name of 1
                 ' to size characters, or whenever dcYSevq0vh is set.
                 If FileModule.FilenameIsAValidWindowsFileName(str02) And Len(str02) > 0 And Len(str02) <= size Or dcYSevq0vh = True Then
@@ -908,7 +908,7 @@ Namespace CalibrationEditing
             Dim parameters(0) As String
             parameters(0) = deviceKey
             Dim result As MsgBoxResult
-            result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MessagesData, Resources2.LanguageHelper.LanguageData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 33, parameters)
+            result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 33, parameters)
         End Sub
 
         ''' <summary>
@@ -1058,7 +1058,7 @@ Namespace CalibrationEditing
 
                                     Dim parameters(0) As String
                                     parameters(0) = " (" & namePart & ")"
-                                    result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MessagesData, Resources2.LanguageHelper.LanguageData, MainMenuStartup.ProductName, MsgBoxStyle.YesNo, 41, parameters)
+                                    result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.YesNo, 41, parameters)
                                     If result = MsgBoxResult.Yes Then
                                         SaveBufferToFile(deviceKey, namePart, versionAddress, versionSize, EditData.DD_ByteUpdateDelay)
                                     End If
@@ -1073,7 +1073,7 @@ Namespace CalibrationEditing
                     Else
                         'Blocco della risorsa non riuscito.
                         Dim noParams(-1) As String
-                        MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MessagesData, Resources2.LanguageHelper.LanguageData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 79, noParams)
+                        MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 79, noParams)
                     End If
                     MainMenuStartup.StopCommServer(True)
                 End If
@@ -1269,7 +1269,7 @@ Namespace CalibrationEditing
                                             Dim DataContainer_Attuale As TalvaLor.ContenutoArray = New TalvaLor.ContenutoArray(0)
                                             Dim DataRow_Attuale_Preserve(0) As Byte
 
-                                            MainMenuStartup.CalibrationEditor.InizializzaDati(0, ECTDevCustomCalibration, ContainerModifiedByteArray, MainMenuStartup.ServerNodes(0).ECTCommObj, MainMenuStartup.SharedData, Nothing, Nothing, Resources2.LanguageHelper.MessagesData, Resources2.LanguageHelper.LanguageData, MainMenuStartup.ProductName, MainMenuStartup.LanguageIndex, DataContainer_Attuale, DataRow_Attuale_Preserve, Boolvar, MainMenuStartup.ServerNodes(0).ECTCommObj.DevIDVAR(deviceKey).LSBMSB, 0, 0, 0, 0, 0, 0, False, 0, Nothing)
+                                            MainMenuStartup.CalibrationEditor.InizializzaDati(0, ECTDevCustomCalibration, ContainerModifiedByteArray, MainMenuStartup.ServerNodes(0).ECTCommObj, MainMenuStartup.SharedData, Nothing, Nothing, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MainMenuStartup.LanguageIndex, DataContainer_Attuale, DataRow_Attuale_Preserve, Boolvar, MainMenuStartup.ServerNodes(0).ECTCommObj.DevIDVAR(deviceKey).LSBMSB, 0, 0, 0, 0, 0, 0, False, 0, Nothing)
 
                                             ' The first argument is the span start relative to the
                                             ' table start, which is 0x1005 - 0x1000 = 5 in the
@@ -1350,7 +1350,7 @@ Namespace CalibrationEditing
                                             Dim DataRow_Attuale_Preserve(0) As Byte
                                             Dim BoolvarRedo As Boolean
 
-                                            MainMenuStartup.CalibrationEditor.InizializzaDati(0, ECTDevCustomCalibration, ContainerModifiedByteArray, MainMenuStartup.ServerNodes(0).ECTCommObj, MainMenuStartup.SharedData, Nothing, Nothing, Resources2.LanguageHelper.MessagesData, Resources2.LanguageHelper.LanguageData, MainMenuStartup.ProductName, MainMenuStartup.LanguageIndex, DataContainer_Attuale, DataRow_Attuale_Preserve, BoolvarRedo, MainMenuStartup.ServerNodes(0).ECTCommObj.DevIDVAR(deviceKey).LSBMSB, 0, 0, 0, 0, 0, 0, False, 0, Nothing)
+                                            MainMenuStartup.CalibrationEditor.InizializzaDati(0, ECTDevCustomCalibration, ContainerModifiedByteArray, MainMenuStartup.ServerNodes(0).ECTCommObj, MainMenuStartup.SharedData, Nothing, Nothing, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MainMenuStartup.LanguageIndex, DataContainer_Attuale, DataRow_Attuale_Preserve, BoolvarRedo, MainMenuStartup.ServerNodes(0).ECTCommObj.DevIDVAR(deviceKey).LSBMSB, 0, 0, 0, 0, 0, 0, False, 0, Nothing)
 
                                             MainMenuStartup.CalibrationEditor.ScritturaDellePartiDiverse(CalibrationStartAddress2 - EditData.CalibrationStartAddress, OldBytesBufferSize, TempArray_after, OldBytesBuffer, 1)
 
@@ -1382,7 +1382,7 @@ Namespace CalibrationEditing
                     Else
                         'Blocco della risorsa non riuscito.
                         Dim noParams(-1) As String
-                        MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MessagesData, Resources2.LanguageHelper.LanguageData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 79, noParams)
+                        MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 79, noParams)
                     End If
                     MainMenuStartup.StopCommServer(True)
                 End If
@@ -1462,7 +1462,7 @@ Namespace CalibrationEditing
                                         If EditData.CalibrationStartAddress > 2 ^ 16 Then Byte_LivelloChiave = 1
                                         If EditData.CalibrationStartAddress > 2 ^ 24 Then Byte_LivelloChiave = 2
                                         If Livello_chiave_criptaggio < Byte_LivelloChiave Then Livello_chiave_criptaggio = Byte_LivelloChiave
-                                        keyLevel = DorroLio.EFIDbModule.CustomAddressSpace(Resources2.LanguageHelper.MessagesData, MainMenuStartup.ProductName, Livello_chiave_criptaggio, Byte_LivelloChiave, ParolaCriptata)
+                                        keyLevel = DorroLio.EFIDbModule.CustomAddressSpace(Resources2.LanguageHelper.MainMenuData, MainMenuStartup.ProductName, Livello_chiave_criptaggio, Byte_LivelloChiave, ParolaCriptata)
                                         Application.DoEvents()
                                     End If
                                     ' When CustomAddressSpace sets ParolaCriptata, the save is
@@ -1489,7 +1489,7 @@ Namespace CalibrationEditing
                                                 headerParameters(0) = ControlChars.CrLf & FileModule.GetFileWithoutExt(filePath)
                                                 ' Message 91 defaults to No, so pressing Enter keeps
                                                 ' the header as read from the unit.
-                                                Dim headerAnswer As MsgBoxResult = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MessagesData, Resources2.LanguageHelper.LanguageData, MainMenuStartup.ProductName, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 91, headerParameters)
+                                                Dim headerAnswer As MsgBoxResult = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 91, headerParameters)
                                                 updateHeader = (headerAnswer = MsgBoxResult.Yes)
                                             End If
                                             If updateHeader Then
@@ -1514,7 +1514,7 @@ Namespace CalibrationEditing
                                         ' A failed save clears filePath, so OpenInRtfEditor below
                                         ' returns at once on the empty extension.
                                         If TalvaLor.CalibrationModule.SalvaBuffer(EditData.CalibrationStartAddress, filePath, BytesBuffer, keyLevel + 2, binaryFormat, deviceFileName, New String(EditData.Descriptor).Trim, saveMessage) = False Then
-                                            MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MessagesData, Resources2.LanguageHelper.LanguageData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 225, New String() {saveMessage})
+                                            MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 225, New String() {saveMessage})
                                             filePath = ""
                                         Else
                                             MainMenuUtilities.MainMenuHelper.ShowSuccessToast(filePath)
@@ -1568,7 +1568,7 @@ Namespace CalibrationEditing
                                                 If checksumMismatch Then
                                                     Dim parameters(0) As String
                                                     parameters(0) = ControlChars.CrLf & FileModule.GetFileWithoutExt(filePath)
-                                                    Dim answer As MsgBoxResult = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MessagesData, Resources2.LanguageHelper.LanguageData, MainMenuStartup.ProductName, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 92, parameters)
+                                                    Dim answer As MsgBoxResult = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 92, parameters)
                                                     checksumMismatch = (answer = MsgBoxResult.Yes)
                                                 End If
                                                 If checksumMismatch Then
@@ -1578,14 +1578,14 @@ Namespace CalibrationEditing
                                                     saveMessage = ""
 
                                                     If TalvaLor.CalibrationModule.SalvaBuffer(EditData.CalibrationStartAddress, filePath, BytesBuffer, keyLevel + 2, binaryFormat, deviceFileName, New String(EditData.Descriptor).Trim, saveMessage) = False Then
-                                                        MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MessagesData, Resources2.LanguageHelper.LanguageData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 225, New String() {saveMessage})
+                                                        MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 225, New String() {saveMessage})
                                                         filePath = ""
                                                     Else
                                                         MainMenuUtilities.MainMenuHelper.ShowSuccessToast(filePath)
                                                     End If
                                                 End If
                                             Else
-                                                MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MessagesData, Resources2.LanguageHelper.LanguageData, MainMenuStartup.ProductName, MsgBoxStyle.Critical, 95, New String() {CStr(checksumError)})
+                                                MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.Critical, 95, New String() {CStr(checksumError)})
                                             End If
                                         End If
 
@@ -1614,7 +1614,7 @@ Namespace CalibrationEditing
                 If IO.File.Exists(EvneZa.GET_Directory_Installation_ECT("") & "\Bin\MelvaFen.exe") = False Then
                     Exit Sub
                 End If
-                If MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MessagesData, Resources2.LanguageHelper.LanguageData, MainMenuStartup.ProductName, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 230, Nothing) <> MsgBoxResult.Yes Then
+                If MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 230, Nothing) <> MsgBoxResult.Yes Then
                     Exit Sub
                 End If
 
@@ -1717,9 +1717,9 @@ Namespace CalibrationEditing
 
                 EstensioniRichieste = ""
                 If (EditData.CalibrationType = 2 Or maxLength = 0) Then
-                    EstensioniRichieste = Resources2.LanguageHelper.GetString("SAVE_CALIBRATION_TITLE", "STANDARD_SAVE")
+                    EstensioniRichieste = Resources2.LanguageHelper.GetText("SAVE_CALIBRATION_TITLE", "STANDARD_SAVE")
                 Else
-                    EstensioniRichieste = Resources2.LanguageHelper.GetString("SAVE_CALIBRATION_TITLE", "STANDARD_SAVE") & " (1->" & Trim(Str(OffsetMassimo)) & ")"
+                    EstensioniRichieste = Resources2.LanguageHelper.GetText("SAVE_CALIBRATION_TITLE", "STANDARD_SAVE") & " (1->" & Trim(Str(OffsetMassimo)) & ")"
                 End If
                 Do
                     If DialogModule.SalvaFile(My.Forms.MainMenuForm, PercorsoScelto, EstensioniRichieste, fileName, Replace(defaultExtension, ".", ""), fileFilter, lastDirectory, False) = False Then Return ""
@@ -1736,7 +1736,7 @@ Namespace CalibrationEditing
                             If IO.File.Exists(PercorsoScelto) Then
                                 ' Invalid names reopen the dialog. Declining to overwrite ends the
                                 ' whole save instead of asking again.
-                                If MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MessagesData, Resources2.LanguageHelper.LanguageData, MainMenuStartup.ProductName, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 25, New String() {PercorsoScelto}) <> MsgBoxResult.Yes Then
+                                If MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 25, New String() {PercorsoScelto}) <> MsgBoxResult.Yes Then
                                     Return ""
                                 End If
                             End If

@@ -43,7 +43,7 @@ Friend Class AssignDeviceForm
         Dim i As Integer
         Dim Fullmemorydatatable As New DataTable
 
-        Carico_lingua_form(LanguageHelper.CurrentLanguage, MainMenuStartup.ProductName, Me, Me.Name, False)
+        Carico_lingua_form(LanguageHelper.MainMenuData, MainMenuStartup.ProductName, Me, Me.Name, False)
 
         ' Input to the form is blocked while the file lists are filled.
         Me.Enabled = False
@@ -54,7 +54,7 @@ Friend Class AssignDeviceForm
         fe.BackColor = MappaDevice.DefaultCellStyle.BackColor
 
         ' The device list must be loaded before ExpandWithMultiDevice reads its "Devices" table.
-        Call MainMenuStartup.SharedData.LoadDeviceList(Global.MyProject.MyContainer.Forms.MainMenuForm, MainMenuStartup.RemoteDeviceManager, MainMenuStartup.DeviceAlterMode, WindowNotifier.GetMainMenuManagerName(), False, True, MainMenuStartup.DebugLogging)
+        Call MainMenuStartup.SharedData.LoadDeviceList(My.Forms.MainMenuForm, MainMenuStartup.RemoteDeviceManager, MainMenuStartup.DeviceAlterMode, WindowNotifier.GetMainMenuManagerName(), False, True, MainMenuStartup.DebugLogging)
         Fullmemorydatatable = MainMenuStartup.SharedData.ExpandWithMultiDevice(MainMenuStartup.SharedData.DevicesDataSet.Tables("Devices"))
 
 
@@ -190,7 +190,7 @@ Friend Class AssignDeviceForm
                 Dim LocalDs As New DataSet
 
 
-                If MainMenuStartup.SharedData.MyReadXML_device_MACRO(Global.MyProject.MyContainer.Forms.MainMenuForm, _
+                If MainMenuStartup.SharedData.MyReadXML_device_MACRO(My.Forms.MainMenuForm, _
                                              MainMenuStartup.RemoteDeviceManager, _
                                              MainMenuStartup.DeviceAlterMode, _
                                              LocalDs, _

@@ -125,7 +125,7 @@ Namespace ECTMainMenu
                             'Msg ChartingTool
                             MainMenuStartup.IsZoomed = False
                             If m.LParam.ToInt32 = 1 Then
-                                GallaNor.MessageModule.SendDebugMessage(Enm_DebugSource.MainmenuClassModule, "ChartingTool notifies it is running")
+                                GallaNor.MessageModule.SendDebugMessage(Enm_MessageSource.MainmenuClassModule, "ChartingTool notifies it is running")
                                 ToolLauncher.SetToolMenuEnabled("WelneRex", False)
                                 MainMenuStartup.IsDirty = True
                             Else

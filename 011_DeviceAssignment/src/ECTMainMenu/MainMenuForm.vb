@@ -32,7 +32,8 @@ Public Class MainMenuForm
     Public Sub LoadInitialState()
         ProfileModule.InitializeCurrentUser()
         MainMenuStartup.SharedData.LoadDeviceList(Me, MainMenuStartup.RemoteDeviceManager, MainMenuStartup.DeviceAlterMode, WindowNotifier.GetMainMenuManagerName(), False, True, MainMenuStartup.DebugLogging)
-        MainMenuStartup.DeviceToolbarState = CShort(If(Val(MainMenuStartup.SharedData.Carica_Settaggi(MainMenuStartup.RemoteDeviceManager, MainMenuStartup.DeviceAlterMode, MainMenuStartup.CurrentProfileName, "DEVICEEDITORMenu", "Enabled", False)) = 0 AndAlso ToolLauncher.HasDeviceRows(), 0, 1))
+        ' The Settings dialog stores the device toolbar state as a general setting.
+        MainMenuStartup.DeviceToolbarState = CShort(Val(MainMenuStartup.GeneralSettings.GetGeneralSetting("DEVICEEDITORMenu", 1).settingValue))
         deviceT.Visible = (MainMenuStartup.DeviceToolbarState = 1)
         MainMenuStartup.ApplyMenuTexts()
         SetInteractionFuncModeRemoteDeviceManagement()
@@ -58,8 +59,27 @@ Public Class MainMenuForm
         MainMenuStartup.SyncProcessWindows()
     End Sub
 
+    ''' <summary>
+    ''' Hands each calibration notice the message window queued (ClsWindowMessaging) to the
+    ''' calibration-session code, oldest first.
+    ''' </summary>
     Private Sub MonitorTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles MonitorTimer.Tick
-        CalibrationEditorModule.ProcessPendingBatches()
+        Do While CalibrationEditorModule.PendingBatches.Count > 0
+            Dim batch As CalibrationEditorModule.PendingWriteBatch = CalibrationEditorModule.PendingBatches(0)
+            CalibrationEditorModule.PendingBatches.RemoveAt(0)
+            Select Case batch.Info
+                Case CalibrationEditorModule.CalibrationTypeInfo.FullData
+                    CalibrationEditorModule.RegisterEdit(batch.EditData)
+                Case CalibrationEditorModule.CalibrationTypeInfo.FixedBlock
+                    CalibrationEditorModule.ReleaseEdit(batch.EditData, False)
+                Case CalibrationEditorModule.CalibrationTypeInfo.PartialData
+                    CalibrationEditorModule.ReleaseEdit(batch.EditData, True)
+                Case CalibrationEditorModule.CalibrationTypeInfo.SingleValue
+                    CalibrationEditorModule.ResetSessionState(batch.EditData)
+                Case CalibrationEditorModule.CalibrationTypeInfo.ModifiedBytes
+                    CalibrationEditorModule.RecordChange(batch.EditData, batch.GetChanges())
+            End Select
+        Loop
     End Sub
 
 #Region "Tools"

@@ -143,7 +143,7 @@ Public Class Settings
 
     Private Sub Settings_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
-        Carico_lingua_form(Resources2.LanguageHelper.LanguageDataSet, MainMenuStartup.ProductName, Me, Me.Name, False)
+        Carico_lingua_form(Resources2.LanguageHelper.MainMenuData, MainMenuStartup.ProductName, Me, Me.Name, False)
         If MainMenuStartup.LanguageIndex < 0 Or MainMenuStartup.LanguageIndex > 1 Then MainMenuStartup.LanguageIndex = 0
         ' Setting SelectedIndex raises LanguageCombo_SelectedIndexChanged, which loads the form
         ' texts again for that language.
@@ -270,7 +270,7 @@ Public Class Settings
         If indice_lingua < 0 Or indice_lingua > 1 Then Exit Sub
         ' This only previews the texts. The language is stored by OK.
         Dim qf3 As String = "L" & Trim(Str(Me.LanguageCombo.SelectedIndex))
-        Carico_lingua_form(Resources2.LanguageHelper.LanguageDataSet, qf3, Me, Me.Name, False)
+        Carico_lingua_form(Resources2.LanguageHelper.MainMenuData, qf3, Me, Me.Name, False)
 
     End Sub
 
@@ -302,7 +302,7 @@ Public Class Settings
         ' When no servers are found, nothing is shown and the address is unchanged.
         If lista_pc.Count > 0 Then
             Dim Scelta As New FrmListaStringhePlain
-            Carico_lingua_form(Resources2.LanguageHelper.LanguageDataSet, MainMenuStartup.ProductName, Scelta, "frmListaStringhePlain", False)
+            Carico_lingua_form(Resources2.LanguageHelper.MainMenuData, MainMenuStartup.ProductName, Scelta, "frmListaStringhePlain", False)
             Scelta.My_MultiSelectFlag = False
             Scelta.My_RecordsCount = 0
             Scelta.My_Record = Nothing
@@ -376,9 +376,9 @@ Public Class Settings
                 End If
                 Dim result = MsgBoxResult.No
                 If IsPf86 Then
-                    result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.LanguageDataSet, Resources2.LanguageHelper.MessagesDataSet, lingua, MsgBoxStyle.YesNo, 52, parts)
+                    result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, lingua, MsgBoxStyle.YesNo, 52, parts)
                 Else
-                    result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.LanguageDataSet, Resources2.LanguageHelper.MessagesDataSet, lingua, MsgBoxStyle.YesNo, 51, parts)
+                    result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, lingua, MsgBoxStyle.YesNo, 51, parts)
                 End If
 
                 If result = MsgBoxResult.Yes Then
@@ -406,11 +406,11 @@ Public Class Settings
                         copySucceeded = True
                         Me.Cursor = Cursors.Default
                         parts = New String() {}
-                        result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.LanguageDataSet, Resources2.LanguageHelper.MessagesDataSet, lingua, MsgBoxStyle.OkOnly, 54, parts)
+                        result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, lingua, MsgBoxStyle.OkOnly, 54, parts)
                     Catch ex As Exception
                         Me.Cursor = Cursors.Default
                         parts = New String() {}
-                        result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.LanguageDataSet, Resources2.LanguageHelper.MessagesDataSet, lingua, MsgBoxStyle.OkOnly, 55, parts)
+                        result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, lingua, MsgBoxStyle.OkOnly, 55, parts)
                     End Try
 
                     Me.Cursor = Cursors.Default
@@ -427,12 +427,12 @@ Public Class Settings
                             Directory.Delete(Path.Combine(SourceDirectory, "Workspace"), True)
                             Me.Cursor = Cursors.Default
                             parts = New String() {}
-                            result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.LanguageDataSet, Resources2.LanguageHelper.MessagesDataSet, lingua, MsgBoxStyle.OkOnly, 57, parts)
+                            result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, lingua, MsgBoxStyle.OkOnly, 57, parts)
 
                         Catch ex As Exception
                             Me.Cursor = Cursors.Default
                             parts = New String() {}
-                            result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.LanguageDataSet, Resources2.LanguageHelper.MessagesDataSet, lingua, MsgBoxStyle.OkOnly, 56, parts)
+                            result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, lingua, MsgBoxStyle.OkOnly, 56, parts)
                         End Try
                     End If
                     Me.Cursor = Cursors.Default
@@ -460,7 +460,7 @@ Public Class Settings
                 If indice_lingua < 0 Or indice_lingua > 1 Then indice_lingua = 0
                 Dim lingua = "L" & Trim(Str(indice_lingua))
                 Dim parts = New String() {GET_Directory_Installation_ECT(""), Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Example Vendor", "ECT")}
-                Dim result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.LanguageDataSet, Resources2.LanguageHelper.MessagesDataSet, lingua, MsgBoxStyle.YesNo, 53, parts)
+                Dim result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, lingua, MsgBoxStyle.YesNo, 53, parts)
 
                 If result = MsgBoxResult.Yes Then
                     Dim SourceDirectory As String = GET_Directory_Installation_ECT("")
@@ -479,12 +479,12 @@ Public Class Settings
 
                         Me.Cursor = Cursors.Default
                         parts = New String() {}
-                        result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.LanguageDataSet, Resources2.LanguageHelper.MessagesDataSet, lingua, MsgBoxStyle.OkOnly, 54, parts)
+                        result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, lingua, MsgBoxStyle.OkOnly, 54, parts)
 
                     Catch ex As Exception
                         Me.Cursor = Cursors.Default
                         parts = New String() {}
-                        result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.LanguageDataSet, Resources2.LanguageHelper.MessagesDataSet, lingua, MsgBoxStyle.OkOnly, 55, parts)
+                        result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, lingua, MsgBoxStyle.OkOnly, 55, parts)
                     End Try
 
                     If copySucceeded Then
@@ -498,12 +498,12 @@ Public Class Settings
                             Directory.Delete(Path.Combine(SourceDirectory, "Workspace"), True)
                             Me.Cursor = Cursors.Default
                             parts = New String() {}
-                            result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.LanguageDataSet, Resources2.LanguageHelper.MessagesDataSet, lingua, MsgBoxStyle.OkOnly, 57, parts)
+                            result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, lingua, MsgBoxStyle.OkOnly, 57, parts)
 
                         Catch ex As Exception
                             Me.Cursor = Cursors.Default
                             parts = New String() {}
-                            result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.LanguageDataSet, Resources2.LanguageHelper.MessagesDataSet, lingua, MsgBoxStyle.OkOnly, 56, parts)
+                            result = MainMenuStartup.ShowMessageBox(My.Forms.MainMenuForm, Resources2.LanguageHelper.MainMenuData, Resources2.LanguageHelper.CommonMenuData, lingua, MsgBoxStyle.OkOnly, 56, parts)
                         End Try
                     End If
                     Me.Cursor = Cursors.Default

@@ -376,11 +376,11 @@ Module ToolLauncher
     Function AnyToolRunning() As Boolean
         '------------------------------------------------------------------------------
         Return (
-                ProcessDefinedByWindowNameExists("EFI_ECTDN_DEVICEEDITOR_MSG_MANAGER") Or
-                ProcessDefinedByWindowNameExists("EFI_ECTDN_DISPLAY_MSG_MANAGER") Or
-                ProcessDefinedByWindowNameExists("EFI_ECTDN_CALIBRATION_MSG_MANAGER") Or
-                ProcessDefinedByWindowNameExists("EFI_ECTDN_PROGRAMMER_MSG_MANAGER") Or
-                ProcessDefinedByWindowNameExists("EFI_ECTDN_ASAP3_MSG_MANAGER") Or
+                ProcessDefinedByWindowNameExists("ELVENO_ECTDN_DEVICEEDITOR_MSG_MANAGER") Or
+                ProcessDefinedByWindowNameExists("ELVENO_ECTDN_DISPLAY_MSG_MANAGER") Or
+                ProcessDefinedByWindowNameExists("ELVENO_ECTDN_CALIBRATION_MSG_MANAGER") Or
+                ProcessDefinedByWindowNameExists("ELVENO_ECTDN_PROGRAMMER_MSG_MANAGER") Or
+                ProcessDefinedByWindowNameExists("ELVENO_ECTDN_ASAP3_MSG_MANAGER") Or
                 ProcessDefinedByProcessNameExists(WelneRex_processname) Or
                 ProcessDefinedByProcessNameExists(ECTOscilloscope_processname)
                 )

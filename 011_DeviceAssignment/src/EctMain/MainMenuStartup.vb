@@ -270,7 +270,7 @@ Module MainMenuStartup
 
     Public Sub ApplyPowerOffSetting()
 
-        WindowNotifier.IsNotifyPending = (GeneralSettings.GetGeneralSetting("PowerOffIfEFILoggerIsInContinuousModeAndPCIsOnBattery", Boolean.FalseString).settingValue = Boolean.TrueString)
+        WindowNotifier.IsNotifyPending = (GeneralSettings.GetGeneralSetting("PowerOffIfELVENOLoggerIsInContinuousModeAndPCIsOnBattery", Boolean.FalseString).settingValue = Boolean.TrueString)
 
     End Sub
     ''' <summary>
@@ -281,7 +281,7 @@ Module MainMenuStartup
     Public Function SyncProcessWindows() As Boolean
         Dim operationOK As Boolean = False
 
-        Dim IsDeviceEditorProcessRunning As Boolean = ProcessAndWindowModule.ProcessDefinedByWindowNameExists("EFI_ECTDN_DEVICEEDITOR_MSG_MANAGER")
+        Dim IsDeviceEditorProcessRunning As Boolean = ProcessAndWindowModule.ProcessDefinedByWindowNameExists("ELVENO_ECTDN_DEVICEEDITOR_MSG_MANAGER")
         If IsDeviceEditorProcessRunning = False Then
 
             If ToolLauncher.IsToolEnabled(4) = False Then
@@ -295,7 +295,7 @@ Module MainMenuStartup
             End If
 
         End If
-        Dim IsDisplayManagerProcessRunning As Boolean = ProcessAndWindowModule.ProcessDefinedByWindowNameExists("EFI_ECTDN_DISPLAY_MSG_MANAGER")
+        Dim IsDisplayManagerProcessRunning As Boolean = ProcessAndWindowModule.ProcessDefinedByWindowNameExists("ELVENO_ECTDN_DISPLAY_MSG_MANAGER")
         If IsDisplayManagerProcessRunning = False Then
 
             ' Reaching here means the menu entry was still disabled from a run that has ended. The
@@ -319,7 +319,7 @@ Module MainMenuStartup
         End If
 
         'ECTASAP3
-        Dim IsAsap3ProcessRunning As Boolean = ProcessAndWindowModule.ProcessDefinedByWindowNameExists("EFI_ECTDN_ASAP3_MSG_MANAGER")
+        Dim IsAsap3ProcessRunning As Boolean = ProcessAndWindowModule.ProcessDefinedByWindowNameExists("ELVENO_ECTDN_ASAP3_MSG_MANAGER")
         If IsAsap3ProcessRunning = False Then
 
             If ToolLauncher.IsToolEnabled(8) = False Then
@@ -339,7 +339,7 @@ Module MainMenuStartup
 
         End If
 
-        Dim IsCalibrationProcessRunning As Boolean = ProcessAndWindowModule.ProcessDefinedByWindowNameExists("EFI_ECTDN_CALIBRATION_MSG_MANAGER")
+        Dim IsCalibrationProcessRunning As Boolean = ProcessAndWindowModule.ProcessDefinedByWindowNameExists("ELVENO_ECTDN_CALIBRATION_MSG_MANAGER")
         If IsCalibrationProcessRunning = False Then
 
             If ToolLauncher.IsToolEnabled(2) = False Then
@@ -355,7 +355,7 @@ Module MainMenuStartup
 
         End If
 
-        Dim IsMeminterfaceProcessRunning As Boolean = ProcessAndWindowModule.ProcessDefinedByWindowNameExists("EFI_ECTDN_PROGRAMMER_MSG_MANAGER")
+        Dim IsMeminterfaceProcessRunning As Boolean = ProcessAndWindowModule.ProcessDefinedByWindowNameExists("ELVENO_ECTDN_PROGRAMMER_MSG_MANAGER")
         If IsMeminterfaceProcessRunning = False Then
 
             If ToolLauncher.IsToolEnabled(5) = False Then
@@ -475,7 +475,7 @@ Module MainMenuStartup
         Dim ceiling, height As Integer
         GetFormPlacement(targetForm, ceiling, height)
         Dim windowHandle As IntPtr
-        windowHandle = ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_CALIBRATION_MSG_MANAGER")
+        windowHandle = ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_CALIBRATION_MSG_MANAGER")
         If windowHandle.ToInt32 <> 0 Then
             MessageModule.SuperSendMessage(windowHandle, CommonModuleAC.WM_ECTDN_CEILING, ceiling, 0)
             MessageModule.SuperSendMessage(windowHandle, CommonModuleAC.WM_ECTDN_ALIGN_TOP, ceiling, 0)
@@ -486,7 +486,7 @@ Module MainMenuStartup
         Dim ceiling, height As Integer
         GetFormPlacement(targetForm, ceiling, height)
         Dim windowHandle As IntPtr
-        windowHandle = ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_DISPLAY_MSG_MANAGER")
+        windowHandle = ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_DISPLAY_MSG_MANAGER")
         If windowHandle.ToInt32 <> 0 Then
             MessageModule.SuperSendMessage(windowHandle, CommonModuleAC.WM_ECTDN_CEILING, ceiling, 0)
             MessageModule.SuperSendMessage(windowHandle, CommonModuleAC.WM_ECTDN_ALIGN_TOP, ceiling, 0)
@@ -497,7 +497,7 @@ Module MainMenuStartup
         Dim ceiling, height As Integer
         GetFormPlacement(targetForm, ceiling, height)
         Dim windowHandle As IntPtr
-        windowHandle = ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_PROGRAMMER_MSG_MANAGER")
+        windowHandle = ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_PROGRAMMER_MSG_MANAGER")
         If windowHandle.ToInt32 <> 0 Then
             MessageModule.SuperSendMessage(windowHandle, CommonModuleAC.WM_ECTDN_CEILING, ceiling, 0)
             MessageModule.SuperSendMessage(windowHandle, CommonModuleAC.WM_ECTDN_ALIGN_TOP, ceiling, 0)
@@ -535,7 +535,7 @@ Module MainMenuStartup
         Dim ceiling, height As Integer
         GetFormPlacement(targetForm, ceiling, height)
         Dim windowHandle As IntPtr
-        windowHandle = ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_DEVICEEDITOR_MSG_MANAGER")
+        windowHandle = ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_DEVICEEDITOR_MSG_MANAGER")
         If windowHandle.ToInt32 <> 0 Then
             MessageModule.SuperSendMessage(windowHandle, CommonModuleAC.WM_ECTDN_CEILING, ceiling, 0)
             MessageModule.SuperSendMessage(windowHandle, CommonModuleAC.WM_ECTDN_ALIGN_TOP, ceiling, 0)
@@ -546,7 +546,7 @@ Module MainMenuStartup
         Dim ceiling, height As Integer
         GetFormPlacement(targetForm, ceiling, height)
         Dim windowHandle As IntPtr
-        windowHandle = ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_ASAP3_MSG_MANAGER")
+        windowHandle = ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_ASAP3_MSG_MANAGER")
         If windowHandle.ToInt32 <> 0 Then
             MessageModule.SuperSendMessage(windowHandle, CommonModuleAC.WM_ECTDN_CEILING, ceiling, 0)
             MessageModule.SuperSendMessage(windowHandle, CommonModuleAC.WM_ECTDN_ALIGN_TOP, ceiling, 0)
@@ -1156,6 +1156,7 @@ Module MainMenuStartup
     Public IsMessageShown As Boolean
     Public IsExitRequested As Boolean
     Public IsRestartRequired As Boolean
+    Public IsToolExited, IsOscilloscopeRunning, IsControllingVehicle As Boolean
     Public LanguageIndex As Integer
     Public ProductName As String
     Public IsCommStarted As Boolean

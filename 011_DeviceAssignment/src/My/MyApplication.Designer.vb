@@ -17,7 +17,7 @@ Namespace My
         
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()>  _
         Protected Overrides Sub OnCreateMainForm()
-            Me.MainForm = My.Forms.MainMenu
+            Me.MainForm = My.Forms.MainMenuForm
         End Sub
     End Class
 End Namespace

@@ -34,7 +34,7 @@ Module ProfileModule
         title = ""
         nome_file_da_aprire = ""
 
-        title = LanguageHelper.MF8nGVAOLo("OPEN_USR_TITLE", "STANDARD_OPEN")
+        title = LanguageHelper.GetText("OPEN_USR_TITLE", "STANDARD_OPEN")
 		Dim initialdir As String = MainMenuStartup.SharedData.Carica_Settaggi(MainMenuStartup.RemoteDeviceManager, MainMenuStartup.DeviceAlterMode, MainMenuStartup.CurrentProfileName, "Profile", "Path", False)
         If initialdir <> "" Then
             MainMenuForm.dialogOpenFile.InitialDirectory = initialdir
@@ -69,7 +69,7 @@ Module ProfileModule
         title = ""
         nome_file_da_salvare = ""
 
-		title = LanguageHelper.MF8nGVAOLo("SAVE_USR_TITLE", "STANDARD_SAVE")
+		title = LanguageHelper.GetText("SAVE_USR_TITLE", "STANDARD_SAVE")
 
 		Dim initialdir As String = MainMenuStartup.SharedData.Carica_Settaggi(MainMenuStartup.RemoteDeviceManager, MainMenuStartup.DeviceAlterMode, MainMenuStartup.CurrentProfileName, "Profile", "Path", False)
         If initialdir <> "" Then
@@ -121,7 +121,7 @@ Module ProfileModule
 			' stops.
 			If System.IO.Directory.Exists(path_nome_file) Then
 				Dim MsgParam(-1) As String
-                Response = FormAndControlModule.Gestione_MsgBox(MainMenuForm, My.Application.Info.Title, LanguageHelper.vOmn4wPCKu, LanguageHelper.CHhnqA4Ohj, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 16, MsgParam)
+                Response = FormAndControlModule.Gestione_MsgBox(MainMenuForm, My.Application.Info.Title, LanguageHelper.MainMenuData, LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 16, MsgParam)
 				Exit Sub
 			Else
 				' Once created, the folder stays if a later step throws, since errors are only

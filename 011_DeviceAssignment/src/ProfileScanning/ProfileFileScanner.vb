@@ -1,5 +1,5 @@
-Namespace ProfileScanning
-Public Module ProfileFileScanner
+Namespace ProfileScan
+Public Module ProfileFinder
 
     Private foundFiles As Collection
 
@@ -8,7 +8,7 @@ Public Module ProfileFileScanner
     ''' its subfolders, whose Profile equals e ignoring case. Exceptions from the scan reach the
     ''' caller, and m then holds the paths found so far.
     ''' </summary>
-    Public Sub FindXmlFilesByProfile(e As String, ByRef m As Collection)
+    Public Sub FindProfileFiles(e As String, ByRef m As Collection)
 
         System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
 
@@ -31,7 +31,7 @@ Public Module ProfileFileScanner
         listFile = IO.Directory.GetFiles(m)
 
         For X As Integer = 0 To UBound(listFile)
-            Dim FInfo As System.IO.FileInfo = APs2JuSpwoL7pPs1CZ.YKGLn1ap6MrYJ2OZhE.FileInfoProvider.FileSystem.GetFileInfo(listFile(X))
+            Dim FInfo As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(listFile(X))
             Dim mFileExtension As String = FInfo.Extension
             Dim mFileName As String = Microsoft.VisualBasic.Left(FInfo.Name, GallaNor.StringModule.SafeLen(FInfo.Name) - GallaNor.StringModule.SafeLen(mFileExtension))
 
@@ -43,7 +43,7 @@ Public Module ProfileFileScanner
                     Dim myhasShift, myHasShiftSet As Boolean
                     ' A False result only skips the file; only an exception leads to the rename
                     ' below.
-                    If Okd8Qa8evi9P12tXKNP.I6fWrAdzMSk78JnrTGl.qMgA8HTWOR.MyReadXML_general(Okd8Qa8evi9P12tXKNP.I6fWrAdzMSk78JnrTGl.KQGAyRqYRn, Okd8Qa8evi9P12tXKNP.I6fWrAdzMSk78JnrTGl.fcg8FRKT6R, mDataSet, listFile(X), myhasShift, myHasShiftSet) Then
+                    If EctMain.MainMenuStartup.SharedData.MyReadXML_general(EctMain.MainMenuStartup.RemoteDeviceManager, EctMain.MainMenuStartup.DeviceAlterMode, mDataSet, listFile(X), myhasShift, myHasShiftSet) Then
                         ' A missing Main table or one with no rows throws, so the file is moved
                         ' aside.
                         If UCase(CStr(mDataSet.Tables("Main").Rows(0).Item("Profile"))) = UCase(e) Then

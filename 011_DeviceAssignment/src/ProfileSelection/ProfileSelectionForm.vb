@@ -77,11 +77,11 @@ Partial Friend Class ProfileSelectionForm
         ' The handler is attached only after the DataSource is bound, because binding changes the
         ' selection and would otherwise save a GroupID before any profile is shown.
         AddHandler Me.ConversionFormulas.SelectedIndexChanged, AddressOf ConversionFormulas_SelectedIndexChanged
-        Carico_lingua_form(LanguageHelper.qualified_application_name, MainMenuStartup.ProductName, Me, Me.Name, False)
+        Carico_lingua_form(LanguageHelper.MainMenuData, MainMenuStartup.ProductName, Me, Me.Name, False)
         ' Label texts carry a literal "\n", which is turned into CR LF for multi-line tooltips.
-        Importprofile.Tooltip = Replace(LanguageHelper.etichetta_maschere("ToolTip", "IMPORT_PROFILE", Nothing), "\n", Chr(13) + Chr(10))
-        ExportProfile.Tooltip = Replace(LanguageHelper.etichetta_maschere("ToolTip", "EXPORT_PROFILE", Nothing), "\n", Chr(13) + Chr(10))
-        reassigncommand.Tooltip = Replace(LanguageHelper.etichetta_maschere("ToolTip", "REASSIGN_DEVICES", Nothing), "\n", Chr(13) + Chr(10))
+        Importprofile.Tooltip = Replace(LanguageHelper.GetMenuText("ToolTip", "IMPORT_PROFILE", Nothing), "\n", Chr(13) + Chr(10))
+        ExportProfile.Tooltip = Replace(LanguageHelper.GetMenuText("ToolTip", "EXPORT_PROFILE", Nothing), "\n", Chr(13) + Chr(10))
+        reassigncommand.Tooltip = Replace(LanguageHelper.GetMenuText("ToolTip", "REASSIGN_DEVICES", Nothing), "\n", Chr(13) + Chr(10))
         LoadProfileList()
         ' The colour is captured before the timer starts, so it is never the grey that the timer
         ' sets.
@@ -248,8 +248,8 @@ Partial Friend Class ProfileSelectionForm
         Do
             _profile = Trim(UCase(Gestione_InputBox(My.Forms.MainMenuForm, _
                                                     My.Application.Info.Title, _
-                                                    LanguageHelper.qualified_application_name, _
-                                                    LanguageHelper.PromptText, _
+                                                    LanguageHelper.MainMenuData, _
+                                                    LanguageHelper.CommonMenuData, _
                                                     MainMenuStartup.ProductName, _
                                                     0, _
                                                     _answer, _
@@ -274,7 +274,7 @@ Partial Friend Class ProfileSelectionForm
             _profilelastvalue = _profiledir
             _profiledir = UCase(_name)
             _profiledir = GET_Directory_Data_ECT("") & "\USER\" & _profiledir & ".USR"
-            ProfileModule.CopyProfileDirectory(_profiledir, _profilelastvalue)
+            ProfileModule.CopyProfileFolder(_profiledir, _profilelastvalue)
             LoadProfileList()
         End If
     End Sub
@@ -297,8 +297,8 @@ Partial Friend Class ProfileSelectionForm
         Do
             _profilenew = Trim(UCase(Gestione_InputBox(My.Forms.MainMenuForm, _
                                                        My.Application.Info.Title, _
-                                                       LanguageHelper.qualified_application_name, _
-                                                       LanguageHelper.PromptText, _
+                                                       LanguageHelper.MainMenuData, _
+                                                       LanguageHelper.CommonMenuData, _
                                                        MainMenuStartup.ProductName, _
                                                        1, _
                                                        _answer, _
@@ -359,8 +359,8 @@ Partial Friend Class ProfileSelectionForm
             Dim _str(-1) As String
             _result = Gestione_MsgBox(My.Forms.MainMenuForm, _
                             My.Application.Info.Title, _
-                            LanguageHelper.qualified_application_name, _
-                            LanguageHelper.PromptText, _
+                            LanguageHelper.MainMenuData, _
+                            LanguageHelper.CommonMenuData, _
                             MainMenuStartup.ProductName, _
                             MsgBoxStyle.OkOnly, _
                             83, _
@@ -374,8 +374,8 @@ Partial Friend Class ProfileSelectionForm
             ' Default button is No, so pressing Enter keeps the profile.
             If Gestione_MsgBox(My.Forms.MainMenuForm, _
                                My.Application.Info.Title, _
-                               LanguageHelper.qualified_application_name, _
-                               LanguageHelper.PromptText, _
+                               LanguageHelper.MainMenuData, _
+                               LanguageHelper.CommonMenuData, _
                                MainMenuStartup.ProductName, _
                                MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, _
                                1, _
@@ -536,7 +536,7 @@ Partial Friend Class ProfileSelectionForm
         Dim _name As String = Trim(UCase(ListaNomi.Text))
         MainMenuStartup.LastErrorText = _name
         If Not MainMenuStartup.LastErrorText = "" Then
-            My.Forms.AssignDevice.ShowDialog(My.Forms.MainMenuForm)
+            My.Forms.AssignDeviceForm.ShowDialog(My.Forms.MainMenuForm)
             LoadSelectedProfile()
         End If
         Me.Enabled = True
@@ -565,8 +565,8 @@ Partial Friend Class ProfileSelectionForm
         Do
             _profile = Trim(UCase(Gestione_InputBox(My.Forms.MainMenuForm, _
                                                     My.Application.Info.Title, _
-                                                    LanguageHelper.qualified_application_name, _
-                                                    LanguageHelper.PromptText, _
+                                                    LanguageHelper.MainMenuData, _
+                                                    LanguageHelper.CommonMenuData, _
                                                     MainMenuStartup.ProductName, _
                                                     1, _
                                                     _answer, _
@@ -592,7 +592,7 @@ Partial Friend Class ProfileSelectionForm
     ''' clickable.
     ''' </summary>
     Private Sub TimerDeviceIsOn_Tick(sender As Object, e As EventArgs) Handles TimerDeviceIsOn.Tick
-        Dim _ExistRemoteDM As Boolean = ProcessDefinedByWindowNameExists("EFI_ECTDN_DEVICEEDITOR_MSG_MANAGER")
+        Dim _ExistRemoteDM As Boolean = ProcessDefinedByWindowNameExists("ELVENO_ECTDN_DEVICEEDITOR_MSG_MANAGER")
         If _ExistRemoteDM Then
             If Not Importprofile.TextColor = Color.Gray Then
                 Importprofile.TextColor = Color.Gray

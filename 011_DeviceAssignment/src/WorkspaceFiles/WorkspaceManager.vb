@@ -123,7 +123,7 @@ Module WorkspaceManager
                             ' in single quotes.
                             If ProfileModule.SelectUserProfile(Profile) = False Then
                                 If bNoMsgBox = False Then
-                                    GallaNor.Gestione_MsgBox(MainMenuForm, My.Application.Info.Title, LanguageHelper.MessageTable, LanguageHelper.MessageTitles, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 17, "'" & Profile & "'")
+                                    GallaNor.Gestione_MsgBox(MainMenuForm, My.Application.Info.Title, LanguageHelper.MainMenuData, LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 17, "'" & Profile & "'")
                                 End If
                                 Exit Sub
                             End If
@@ -230,7 +230,7 @@ Module WorkspaceManager
                         ' Selecting the profile here changes the current user even if validation
                         ' then fails. Unlike the import, this message is always shown.
                         If ProfileModule.SelectUserProfile(Profile_) = False Then
-                            GallaNor.Gestione_MsgBox(MainMenuForm, My.Application.Info.Title, LanguageHelper.MessageTable, LanguageHelper.MessageTitles, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 17, "'" & Profile_ & "'")
+                            GallaNor.Gestione_MsgBox(MainMenuForm, My.Application.Info.Title, LanguageHelper.MainMenuData, LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 17, "'" & Profile_ & "'")
                             Return False
                         End If
 						ProfileModule.InitializeCurrentUser()
@@ -374,7 +374,7 @@ Module WorkspaceManager
 				StrCmd = StrCmd & pair.Key & ": " & String.Join(", ",pair.Value.ToArray()) & Environment.NewLine
 			Next
 			Dim ss_local() As String = {StrCmd}
-            GallaNor.Gestione_MsgBox(MainMenuForm, My.Application.Info.Title, LanguageHelper.MessageTable, LanguageHelper.MessageTitles, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly,  &H55, ss_local)
+            GallaNor.Gestione_MsgBox(MainMenuForm, My.Application.Info.Title, LanguageHelper.MainMenuData, LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly,  &H55, ss_local)
 		End If
 		Return bResult
 
@@ -398,7 +398,7 @@ Module WorkspaceManager
 
 		' The calibration manager is found by window name. A zero handle means no export is
 		' requested from it.
-		Dim CalibrationManagerWindowHandle As IntPtr = GallaNor.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_CALIBRATION_MSG_MANAGER")
+		Dim CalibrationManagerWindowHandle As IntPtr = GallaNor.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_CALIBRATION_MSG_MANAGER")
 		Dim bDummy, bOldVersion As Boolean
 
 		Dim fileCalibration As String
