@@ -424,4 +424,18 @@ Public Module DeviceProperties
     End Sub
 
 
+    ''' <summary>
+    ''' Returns at once for a negative index, leaving devicename and SalvaFlagOut unchanged.
+    ''' </summary>
+    Sub GetMainDevicePropertiesByDeviceIndex(ByVal ECTDevicesXMLClassObj As EvmeLor, ByVal ECTCommObj As SyneBex, ByVal mylines As List(Of String), ByVal On_Line_mode As Boolean, ByRef SalvaFlagOut As Boolean, ByVal ReadStaticTableStartAddress As Boolean, ByVal ForceStaticTableRead As Boolean, ByRef LocalDataSet As DataSet, ByVal DeviceIsEncrypted As Boolean, ByRef devicename As String, ByVal DeviceListindex As Integer)
+        If DeviceListindex < 0 Then Return
+        Dim NomeCompletoDeviceTarget = ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(DeviceListindex)
+        GetMainDevicePropertiesByDeviceFullName(ECTDevicesXMLClassObj, ECTCommObj, mylines, On_Line_mode, SalvaFlagOut, ReadStaticTableStartAddress, ForceStaticTableRead, LocalDataSet, DeviceIsEncrypted, devicename, NomeCompletoDeviceTarget)
+    End Sub
+
+    ' The older callers' form of Get_Properties_ByDeviceName: devicename gets the DevIDVAR key.
+    Sub GetMainDevicePropertiesByDeviceFullName(ByVal ECTDevicesXMLClassObj As EvmeLor, ByVal ECTCommObj As SyneBex, ByVal mylines As List(Of String), ByVal On_Line_mode As Boolean, ByRef SalvaFlagOut As Boolean, ByVal ReadStaticTableStartAddress As Boolean, ByVal ForceStaticTableRead As Boolean, ByRef LocalDataSet As DataSet, ByVal DeviceIsEncrypted As Boolean, ByRef devicename As String, ByVal NomeCompletoDeviceTarget As String)
+        Get_Properties_ByDeviceName(ECTDevicesXMLClassObj, ECTCommObj, mylines, On_Line_mode, SalvaFlagOut, ReadStaticTableStartAddress, ForceStaticTableRead, LocalDataSet, DeviceIsEncrypted, NomeCompletoDeviceTarget, devicename)
+    End Sub
+
 End Module

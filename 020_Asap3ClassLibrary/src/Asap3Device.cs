@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 
-using RenveRix;
+using TalvaLor; using DorroLio;
 
 using CalneZa;
 
@@ -507,8 +507,8 @@ namespace Asap3ClassLibrary
         /// </summary>
         private static void LetturaDatiConsistentiFinestreAttiveWithMaskCan_ASAP3(SyneBex ECTCommObj, AccessoType[] AccessiS_1Based, uint AccessiTotali__1Based, ref Dictionary<string, DevToReadFromType> DevToReadFrom, ref MemoryMapType[] MemoryMap)
         {
-            RenveRix.SyneBex.ID11BIT_NAMED_DeviceVarLocation[] DeviceAddressedVarLocationS_1var = new RenveRix.SyneBex.ID11BIT_NAMED_DeviceVarLocation[1]; //da riempire e passare
-            RenveRix.SyneBex.ID11BIT_NAMED_DeviceShortInfoExtended[] DeviceAddressedShortInfoExtended_1var = new RenveRix.SyneBex.ID11BIT_NAMED_DeviceShortInfoExtended[1];
+            TalvaLor.SyneBex.ID11BIT_NAMED_DeviceVarLocation[] DeviceAddressedVarLocationS_1var = new TalvaLor.SyneBex.ID11BIT_NAMED_DeviceVarLocation[1]; //da riempire e passare
+            TalvaLor.SyneBex.ID11BIT_NAMED_DeviceShortInfoExtended[] DeviceAddressedShortInfoExtended_1var = new TalvaLor.SyneBex.ID11BIT_NAMED_DeviceShortInfoExtended[1];
 
             int DVLCounter = 0;
             int DVLCounter2 = 0;
@@ -640,29 +640,29 @@ namespace Asap3ClassLibrary
         /// scatter loops must match exactly.
         /// </summary>
         private static void LetturaDatiConsistentiFinestreAttiveRoutineCoreWithMaskCan_ASAP3(SyneBex ECTCommObj,
-            ref RenveRix.SyneBex.ID11BIT_NAMED_DeviceVarLocation[] DeviceAddressedVarLocationS_1var,
+            ref TalvaLor.SyneBex.ID11BIT_NAMED_DeviceVarLocation[] DeviceAddressedVarLocationS_1var,
             ref int DVLCounter,
-            ref RenveRix.SyneBex.ID11BIT_NAMED_DeviceShortInfoExtended[] DeviceAddressedShortInfoExtended_1var,
+            ref TalvaLor.SyneBex.ID11BIT_NAMED_DeviceShortInfoExtended[] DeviceAddressedShortInfoExtended_1var,
             int DVECounter)
         {
             int Indice, DevLocalCounter;
             bool localBool, localBool2;
 
-            RenveRix.SyneBex.ID11BIT_SHARED_DeviceShortInfoExtended[] DeviceAddressedShortInfoExtended_1varshared;
+            TalvaLor.SyneBex.ID11BIT_SHARED_DeviceShortInfoExtended[] DeviceAddressedShortInfoExtended_1varshared;
 
 
-            RenveRix.SyneBex.ID11BIT_SHARED_DeviceVarLocation[]
+            TalvaLor.SyneBex.ID11BIT_SHARED_DeviceVarLocation[]
 DLVShared;
 
             for (Indice = 1; Indice <= DVECounter; Indice++)
             {
-                DeviceAddressedShortInfoExtended_1varshared = new RenveRix.SyneBex.ID11BIT_SHARED_DeviceShortInfoExtended[2];
+                DeviceAddressedShortInfoExtended_1varshared = new TalvaLor.SyneBex.ID11BIT_SHARED_DeviceShortInfoExtended[2];
 
                 DeviceAddressedShortInfoExtended_1varshared[1] = DeviceAddressedShortInfoExtended_1var[Indice].DSIE;
 
                 DevLocalCounter = 0;
 
-                DLVShared = new RenveRix.SyneBex.ID11BIT_SHARED_DeviceVarLocation[DeviceAddressedVarLocationS_1var.Length];
+                DLVShared = new TalvaLor.SyneBex.ID11BIT_SHARED_DeviceVarLocation[DeviceAddressedVarLocationS_1var.Length];
 
                 for (int Counter = 1; Counter <= DVLCounter; Counter++)
                 {

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Text;
 using System.IO.Ports;
 using CalneZa;
-using RenveRix;
+using TalvaLor; using DorroLio;
 using Signals;
 
 namespace Asap3ClassLibrary

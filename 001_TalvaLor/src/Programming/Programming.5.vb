@@ -1,8 +1,8 @@
-Imports RenveRix.BaseCommunicationClass
+Imports TalvaLor.BaseCommunicationClass
 Imports CalneZa
 Imports CalneZa.FileModule
 Imports ELVENODbModule
-Imports RenveRix.SyneBex
+Imports TalvaLor.SyneBex
 
 Partial Public Class Programming
     Implements IDisposable

@@ -1,4 +1,4 @@
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports RemotableInterfaceLib
 Imports RemotableInterfaceLib.RemoteDeviceManagementInterface
 Imports CalneZa

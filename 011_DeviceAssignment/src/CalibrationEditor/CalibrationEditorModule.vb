@@ -105,7 +105,7 @@ Namespace CalibrationEditor
                     If Not (AppState.SharedData.MyReadXML_device_MACRO(My.Forms.MainWindow, AppState.RemoteManager, d, idx, deviceReadFlag, 0, False, False, 0, 0, True, AppendItemDbByMemMap, False, False)) Then Return
 
                     Dim checkDeviceParameters As Boolean = False
-                    RenveRix.DeviceProperties.GetMainDevicePropertiesByDeviceIndex(AppState.SharedData, AppState.Devices(0).ECTCommObj, AppState.DeviceConnection, False, checkDeviceParameters, False, False, d, AppendItemDbByMemMap, BaseName, idx)
+                    TalvaLor.DeviceProperties.GetMainDevicePropertiesByDeviceIndex(AppState.SharedData, AppState.Devices(0).ECTCommObj, AppState.DeviceConnection, False, checkDeviceParameters, False, False, d, AppendItemDbByMemMap, BaseName, idx)
 
                     AppState.CalibrationTools.SetCommonPassword(AppState.Devices(0).ECTCommObj, BaseName, Me.EditedCalibration.CalibrationIndex1based, "")
                 End If
@@ -129,7 +129,7 @@ Namespace CalibrationEditor
                 If Not (AppState.SharedData.MyReadXML_device_MACRO(My.Forms.MainWindow, AppState.RemoteManager, d, idx, deviceReadFlag, 0, False, False, 0, 0, True, AppendItemDbByMemMap, False, False)) Then Return
 
                 Dim checkDeviceParameters As Boolean = False
-                RenveRix.DeviceProperties.GetMainDevicePropertiesByDeviceIndex(AppState.SharedData, AppState.Devices(0).ECTCommObj, AppState.DeviceConnection, False, checkDeviceParameters, False, False, d, AppendItemDbByMemMap, BaseName, idx)
+                TalvaLor.DeviceProperties.GetMainDevicePropertiesByDeviceIndex(AppState.SharedData, AppState.Devices(0).ECTCommObj, AppState.DeviceConnection, False, checkDeviceParameters, False, False, d, AppendItemDbByMemMap, BaseName, idx)
 
                 If AppState.TryConnect() Then
                     If AppState.Devices(0).ECTCommObj.SCO_Client_LockForMe = 1 Then
@@ -278,7 +278,7 @@ Namespace CalibrationEditor
                 If Not (AppState.SharedData.MyReadXML_device_MACRO(My.Forms.MainWindow, AppState.RemoteManager, d, idx, deviceReadFlag, 0, False, False, 0, 0, True, AppendItemDbByMemMap, False, False)) Then Return
 
                 Dim checkDeviceParameters As Boolean = False
-                RenveRix.DeviceProperties.GetMainDevicePropertiesByDeviceIndex(AppState.SharedData, AppState.Devices(0).ECTCommObj, AppState.DeviceConnection, False, checkDeviceParameters, False, False, d, AppendItemDbByMemMap, BaseName, idx)
+                TalvaLor.DeviceProperties.GetMainDevicePropertiesByDeviceIndex(AppState.SharedData, AppState.Devices(0).ECTCommObj, AppState.DeviceConnection, False, checkDeviceParameters, False, False, d, AppendItemDbByMemMap, BaseName, idx)
 
                 If AppState.TryConnect() Then
                     If AppState.Devices(0).ECTCommObj.SCO_Client_LockForMe = 1 Then
@@ -343,7 +343,7 @@ Namespace CalibrationEditor
 
                                             Dim af(-1) As CalneZa.EvneZa.ModifiedByteInfo
                                             Array.Resize(af, 0)
-                                            Dim ByteCambiati As New RenveRix.ContenutoArray(0)
+                                            Dim ByteCambiati As New TalvaLor.ContenutoArray(0)
                                             Dim Buffer(0, 0) As Byte
                                             Dim CambiamentoStampato As Boolean
 
@@ -426,7 +426,7 @@ Namespace CalibrationEditor
 
                                             Dim af(-1) As CalneZa.EvneZa.ModifiedByteInfo
                                             Array.Resize(af, 0)
-                                            Dim ByteCambiati As New RenveRix.ContenutoArray(0)
+                                            Dim ByteCambiati As New TalvaLor.ContenutoArray(0)
                                             Dim Buffer(0, 0) As Byte
                                             Dim CambiamentoStampato As Boolean
 
@@ -481,7 +481,7 @@ Namespace CalibrationEditor
                 If Not (AppState.SharedData.MyReadXML_device_MACRO(My.Forms.MainWindow, AppState.RemoteManager, d, idx, deviceReadFlag, 0, False, False, 0, 0, True, AppendItemDbByMemMap, False, False)) Then Return
 
                 Dim checkDeviceParameters As Boolean = False
-                RenveRix.DeviceProperties.GetMainDevicePropertiesByDeviceIndex(AppState.SharedData, AppState.Devices(0).ECTCommObj, AppState.DeviceConnection, False, checkDeviceParameters, False, False, d, AppendItemDbByMemMap, BaseName, idx)
+                TalvaLor.DeviceProperties.GetMainDevicePropertiesByDeviceIndex(AppState.SharedData, AppState.Devices(0).ECTCommObj, AppState.DeviceConnection, False, checkDeviceParameters, False, False, d, AppendItemDbByMemMap, BaseName, idx)
 
                 If AppState.TryConnect() Then
                     Dim adrsTabStatic As New CalneZa.AddressS
@@ -545,7 +545,7 @@ Namespace CalibrationEditor
                                         If askLoadExeCustomAddressingFileType < minFileType Then
                                             askLoadExeCustomAddressingFileType = minFileType
                                         End If
-                                        fileMetaVersion = RenveRix.EFIDbModule.CustomAddressSpace(ResourceStrings.AppTitle, AppState.Language, askLoadExeCustomAddressingFileType, minFileType, aaf5)
+                                        fileMetaVersion = DorroLio.EFIDbModule.CustomAddressSpace(ResourceStrings.AppTitle, AppState.Language, askLoadExeCustomAddressingFileType, minFileType, aaf5)
                                         System.Windows.Forms.Application.DoEvents()
                                     End If
                                     ' When aaf5 comes back True, nothing is saved and the notes
@@ -582,7 +582,7 @@ Namespace CalibrationEditor
                                         End If
 
                                         Dim cFRAZZA As String = ""
-                                        If Not (RenveRix.EFIDbModule.SalvaBuffer(EditedCalibration.CalibrationStartAddress, fileToOpen, buffer, fileMetaVersion + 2, IsHexNumber, devName, New String(EditedCalibration.Descriptor).Trim, cFRAZZA)) Then
+                                        If Not (TalvaLor.CalibrationModule.SalvaBuffer(EditedCalibration.CalibrationStartAddress, fileToOpen, buffer, fileMetaVersion + 2, IsHexNumber, devName, New String(EditedCalibration.Descriptor).Trim, cFRAZZA)) Then
                                             AppState.ShowMessage(My.Forms.MainWindow, ResourceStrings.AppTitle, ResourceStrings.TextDatabase, AppState.Language, MsgBoxStyle.OkOnly, 225, New String() {cFRAZZA})
                                             fileToOpen = ""
                                         Else
@@ -637,7 +637,7 @@ Namespace CalibrationEditor
                                                 If ProceedAggiornaCKEITAB Then
                                                     CalneZa.ECTCalibrationMethods.AggiornaCheckSumBufferTabella(buffer, cs1, k.lunghezza_in_bytes.QByte, k.byte_inizio.QByte)
                                                     cFRAZZA = ""
-                                                    If Not (RenveRix.EFIDbModule.SalvaBuffer(EditedCalibration.CalibrationStartAddress, fileToOpen, buffer, fileMetaVersion + 2, IsHexNumber, devName, New String(EditedCalibration.Descriptor).Trim, cFRAZZA)) Then
+                                                    If Not (TalvaLor.CalibrationModule.SalvaBuffer(EditedCalibration.CalibrationStartAddress, fileToOpen, buffer, fileMetaVersion + 2, IsHexNumber, devName, New String(EditedCalibration.Descriptor).Trim, cFRAZZA)) Then
                                                         AppState.ShowMessage(My.Forms.MainWindow, ResourceStrings.AppTitle, ResourceStrings.TextDatabase, AppState.Language, MsgBoxStyle.OkOnly, 225, New String() {cFRAZZA})
                                                         fileToOpen = ""
                                                     Else
@@ -1523,7 +1523,7 @@ jumper:
             If CStr(dao(0).Item(resetColumn)) = "" Then Exit Sub
             If AppState.ShowMessage(My.Forms.MainWindow, ResourceStrings.AppTitle, ResourceStrings.TextDatabase, AppState.Language, MsgBoxStyle.YesNo, 78, New String() {}) <> MsgBoxResult.Yes Then
             Else
-                Dim ctw As New RenveRix.CtrlWinClass()
+                Dim ctw As New TalvaLor.CtrlWinClass()
                 Dim temp4 As Integer
                 ctw.VarAddressAndSize.VarSource.FullAddressProperty(True) = AppState.Devices(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(True, devBaseName, "", "", CStr(dao(0).Item(resetColumn)), temp4)
 

@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System.IO
 Imports CalneZa
-Imports RenveRix
+Imports TalvaLor, DorroLio
 
 Namespace UserProfiles
     Module ProfileManager
@@ -382,7 +382,7 @@ Namespace UserProfiles
                         Else
                         End If
                     Else
-                        Dim prfDATA() As RenveRix.EFIDbModule.profiledata
+                        Dim prfDATA() As DorroLio.EFIDbModule.profiledata
                         ' The profile folders exist but none is valid from the registry, so the
                         ' most recently used indexed profile is chosen.
                         prfDATA = GetRecentProfiles(1)
@@ -691,9 +691,9 @@ Namespace UserProfiles
         ''' Number must be at least 1. At most Number profiles are returned, most recently used
         ''' first, with names and descriptions uppercased.
         ''' </summary>
-        Function GetRecentProfiles(ByVal Number As Integer) As RenveRix.EFIDbModule.profiledata()
+        Function GetRecentProfiles(ByVal Number As Integer) As DorroLio.EFIDbModule.profiledata()
             Dim progressivo As Integer = -1
-            Dim result(Number - 1) As RenveRix.EFIDbModule.profiledata
+            Dim result(Number - 1) As DorroLio.EFIDbModule.profiledata
             Dim s3idb_table As System.Data.DataTable
             s3idb_table = GetProfileTable()
             Dim s3idb_sortable_table As System.Data.DataView

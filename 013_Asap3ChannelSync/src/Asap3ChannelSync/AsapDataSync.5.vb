@@ -1,5 +1,5 @@
 Imports Asap3ClassLibrary
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports CalneZa
 
 Namespace Asap3ChannelSync

@@ -1,6 +1,6 @@
 Imports Asap3ClassLibrary
 Imports DeviceSession
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports MessageDialogs
 Imports SecurityProvider
 
@@ -67,7 +67,7 @@ Partial Module AsapDataSync
 
     Public Sub ShowAuthorizationFailure(ByVal caller As Form, ByVal PreloadpGrid As DataSet, ByVal pGrid As DataSet, _
                                         ByVal title As String, Optional ByVal Macro As String() = Nothing)
-        Dim ReasonOfFailure As RenveRix.SyneBex.RAGIONE_FALLIMENTO
+        Dim ReasonOfFailure As TalvaLor.SyneBex.RAGIONE_FALLIMENTO
         ' The reason is always read from the first entry of WK1tjMD4d0.
         ReasonOfFailure = WK1tjMD4d0(0).ECTCommObj.RisultatoLetturaAutorizzazioni_RagioneFallimento
         ' Each failure reason shows its own message, 1400 to 1404. Any other reason shows nothing.

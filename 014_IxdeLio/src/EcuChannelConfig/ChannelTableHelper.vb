@@ -8,7 +8,7 @@ Module ChannelTableHelper
     ''' is shown and no row is touched.
     ''' </summary>
     Public Sub RefreshChannelByteSizes()
-        Dim StandardAddressObj As New RenveRix.CtrlWinClass
+        Dim StandardAddressObj As New TalvaLor.CtrlWinClass
         Dim CurAddress As CalneZa.AddressS
         Dim HasLoggerColumn As Boolean
         Dim CanaleDeviSegnato As Boolean
@@ -101,7 +101,7 @@ Module ChannelTableHelper
     ''' </summary>
     Public Function GetChannelDesignedSize(ByVal ChannelTableIndex As Integer) As Integer
         Dim GotSize As Integer = -1
-        Dim StandardAddressObj As New RenveRix.CtrlWinClass
+        Dim StandardAddressObj As New TalvaLor.CtrlWinClass
         Dim CurAddress As CalneZa.AddressS
 
         DeviceControl.DeviceCommands.StartCommunication()
@@ -131,7 +131,7 @@ Module ChannelTableHelper
     ''' not from the table row.
     ''' </summary>
     Public Sub ReadChannelValue()
-        Dim StandardAddressObj As New RenveRix.CtrlWinClass
+        Dim StandardAddressObj As New TalvaLor.CtrlWinClass
         Dim ValoreSingoloFiscoECU_Num As ULong = 0
         Dim NewIngValue As Double = 0
         Dim ValoreSingoloStringa As String

@@ -1,4 +1,4 @@
-Imports RenveRix.EFIDbModule
+Imports DorroLio.EFIDbModule
 Imports CalneZa.EvneZa
 Imports CalneZa.StringModule
 Imports CalneZa.RegistryUtilityModule
@@ -160,7 +160,7 @@ Partial Module StartupModule
     ''' </summary>
     Public Sub ReleaseResources()
         WindowMessaging.Dispose()
-        For Each node As RenveRix.ECTServerNode In ServerNodes
+        For Each node As TalvaLor.ECTServerNode In ServerNodes
             node.Dispose()
             node = Nothing
         Next

@@ -100,13 +100,13 @@ Partial Module StartupModule
     Public IsFirstRun As Boolean
     Public AboutForm As CalneZa.AboutBox
     Public AppLevelSettings As CalneZa.ApplicationLevelSettings
-    Public SharedData As RenveRix.EvmeLor
+    Public SharedData As DorroLio.EvmeLor
     ''' <summary>
     ''' InitializeApplication uses element 0, so the list must hold at least one node before it
     ''' runs; ReleaseResources disposes every node.
     ''' </summary>
-    Public ServerNodes As List(Of RenveRix.ECTServerNode)
-    Public DeviceScanner As RenveRix.ECTScanForDevice
+    Public ServerNodes As List(Of TalvaLor.ECTServerNode)
+    Public DeviceScanner As TalvaLor.ECTScanForDevice
     Public RemoteManagerStarter As RemoteDeviceManagementStartStop.RemoteDeviceManagementStartStopClass
     Public RemoteManager As RemotableInterfaceLib.RemoteDeviceManagementInterface
     Public ElfReader As IxdeLio.ElfClass

@@ -1,7 +1,7 @@
 Imports CalneZa.Debug
 Imports CalneZa.ResourceAlert_Interface
 Imports CalneZa.MakeItemPositionedModule
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports CalneZa.RegistryUtilityModule
 Imports CalneZa.MessageModule
 Imports CalneZa.VersionModule

@@ -1,5 +1,5 @@
 Imports AppRoot
-Imports RenveRix
+Imports TalvaLor, DorroLio
 
 Namespace DeviceSync
 Module MainDeviceLoader

@@ -1954,7 +1954,7 @@ Partial Module CompareLogic
                 If PrimoDiverso > 0 Then
                     Dim OffsetIniziale As Integer = PrimoDiverso - 1
                     Dim NumeroBytes As Integer = UltimoDiverso - PrimoDiverso + 1
-                    Dim Programmatore As New RenveRix.Programming(CommunicationPolling.CalibrationProgressService.GetProgressService(), AppConstants.VectorDisplayHost.ProgrammingOwner, AppConstants.VectorDisplayHost.ProgrammingOptions, CommunicationSettings, CalibEditors(IndiceDestinazione).servernodeslist(0).ECTCommObj, CalibEditors(IndiceDestinazione).CalibECTDevicesXMLClassObj, AppConstants.VectorDisplayHost.DeviceManager)
+                    Dim Programmatore As New TalvaLor.Programming(CommunicationPolling.CalibrationProgressService.GetProgressService(), AppConstants.VectorDisplayHost.ProgrammingOwner, AppConstants.VectorDisplayHost.ProgrammingOptions, CommunicationSettings, CalibEditors(IndiceDestinazione).servernodeslist(0).ECTCommObj, CalibEditors(IndiceDestinazione).CalibECTDevicesXMLClassObj, AppConstants.VectorDisplayHost.DeviceManager)
                     Dim DimensionePrecedente As Integer = BufferModifiche.Length
                     ' The buffer grows by exactly the bytes about to be written. The new entries
                     ' from DimensionePrecedente onward record each destination offset and the

@@ -1,5 +1,5 @@
 Imports CalneZa
-Imports RenveRix
+Imports TalvaLor, DorroLio
 
 Namespace DalmeTra
 ''' <summary>

@@ -1,6 +1,6 @@
 Imports CalneZa.CommonModuleAC
 Imports Nevron.Chart
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports System.Data.SqlClient
 Imports DevComponents.TreeGX
 Imports CalneZa

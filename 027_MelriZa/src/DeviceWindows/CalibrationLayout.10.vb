@@ -30,7 +30,7 @@ Partial Friend Class CalibrationLayout
         End If
 
         ' ControlList holds controls of every window, so each one is filtered by its window index.
-        For Each ppppp As RenveRix.CtrlWinClass In AppContext.AppState.ControlList
+        For Each ppppp As TalvaLor.CtrlWinClass In AppContext.AppState.ControlList
 
             ' Updatable and CustomSpedDefaultSeDisab are per-iteration copies. Clearing them below
             ' for a shadowed F4 knob never changes the control itself.
@@ -95,7 +95,7 @@ Partial Friend Class CalibrationLayout
                                 If ((Not (Common.WindowManager.FormManagementIndex = Me.WindowIndex)) _
                                     Or (AppContext.AppState.DisplayStates(WindowIndex).Oggetto_focusato <> ppppp.ID)) Then
                                     'forzo a inizio ciclo sia che il controllo e' potenziometro sia che non lo e'
-                                    For Each ppppp_B As RenveRix.CtrlWinClass In AppContext.AppState.ControlList
+                                    For Each ppppp_B As TalvaLor.CtrlWinClass In AppContext.AppState.ControlList
                                         If ppppp_B.MyKeyInCollection <> ppppp.MyKeyInCollection Then
                                             If ppppp_B.tipo = 6 Then 'rotating +pushbasso P/D
                                                 If ppppp_B.VarAddressAndSize.VarSource.FullAddressProperty(AppContext.AppState.MainVariable).ReadOnlyAddressValue _
@@ -220,9 +220,9 @@ Partial Friend Class CalibrationLayout
                             temp_crop_binvalue = Ingtobin_X(tmp_DatoConv, ppppp.CustomG1, ppppp.CustomO1, ppppp.CustomG2, ppppp.CustomO2, bytes_filtrati, IsSigned(ppppp.CustomConversionANDType))
                             tmp_DatoConv = Bintoing_X(temp_crop_binvalue, ppppp.CustomG1, ppppp.CustomO1, ppppp.CustomG2, ppppp.CustomO2, bytes_filtrati, IsSigned(ppppp.CustomConversionANDType))
 
-                            ppppp.DatoConv = tmp_DatoConv
+                            ppppp.Dato_ING_Scaled = tmp_DatoConv
                             'conversione in stringa senza segno
-                            dgfgffgr = StringModule.NUM_to_STRINGA_formato(ppppp.DatoConv, ppppp.CustomFormat)
+                            dgfgffgr = StringModule.NUM_to_STRINGA_formato(ppppp.Dato_ING_Scaled, ppppp.CustomFormat)
 
 
                             If (Updatable And ppppp.SliderID = 7) Then ' Solo F4 forzo in binario durante lo slider
@@ -243,9 +243,9 @@ Partial Friend Class CalibrationLayout
                                 binvalue = ppppp.ValoreBinarioDaDevice_positivo
                                 binvalue = Bintoing_X(ForcePositive(binvalue, ppppp.VarAddressAndSize.VarSource.CustomSize(AppContext.AppState.MainVariable), IsSigned(ppppp.CustomConversionANDType)), ppppp.CustomG1, ppppp.CustomO1, ppppp.CustomG2, ppppp.CustomO2, ppppp.VarAddressAndSize.VarSource.CustomSize(AppContext.AppState.MainVariable), IsSigned(ppppp.CustomConversionANDType))
                             End If
-                            ppppp.DatoConv = binvalue
+                            ppppp.Dato_ING_Scaled = binvalue
                             'conversione in stringa senza segno
-                            dgfgffgr = StringModule.NUM_to_STRINGA_formato(ppppp.DatoConv, ppppp.CustomFormat)
+                            dgfgffgr = StringModule.NUM_to_STRINGA_formato(ppppp.Dato_ING_Scaled, ppppp.CustomFormat)
 
                         Case 4
 
@@ -257,7 +257,7 @@ Partial Friend Class CalibrationLayout
                                 binvalue = ppppp.ValoreBinarioDaDevice_positivo
                                 binvalue = Bintoing_X(ForcePositive(binvalue, ppppp.VarAddressAndSize.VarSource.CustomSize(AppContext.AppState.MainVariable), IsSigned(ppppp.CustomConversionANDType)), ppppp.CustomG1, ppppp.CustomO1, ppppp.CustomG2, ppppp.CustomO2, ppppp.VarAddressAndSize.VarSource.CustomSize(AppContext.AppState.MainVariable), IsSigned(ppppp.CustomConversionANDType))
                             End If
-                            ppppp.DatoConv = binvalue
+                            ppppp.Dato_ING_Scaled = binvalue
                             ' For "T", "B1" and "B0" no number text is built here. Their LED
                             ' drawing works from DatoHex_Interpretato or the raw bits instead of
                             ' dgfgffgr.
@@ -267,7 +267,7 @@ Partial Friend Class CalibrationLayout
 
                                 Case Else
                                     'conversione in stringa senza segno
-                                    dgfgffgr = StringModule.NUM_to_STRINGA_formato(ppppp.DatoConv, ppppp.CustomFormat)
+                                    dgfgffgr = StringModule.NUM_to_STRINGA_formato(ppppp.Dato_ING_Scaled, ppppp.CustomFormat)
                             End Select
                         Case 3
                             'lasciamo stare solo comunicazione
@@ -464,7 +464,7 @@ Partial Friend Class CalibrationLayout
 
                             Else
                                 'DA TENERE QUI CI PENSO....
-                                SetGaugeValue(ppppp, ppppp.DatoConv)
+                                SetGaugeValue(ppppp, ppppp.Dato_ING_Scaled)
 
 
                                 If CType(controllo_display_GRAP.MyGauge.GaugeItems("MyValue"), DevComponents.Instrumentation.GaugeText).Text <> dgfgffgr Then
@@ -591,7 +591,7 @@ Partial Friend Class CalibrationLayout
 
                                         Case Else
 
-                                            tmp_BinValue = ppppp.DatoConv
+                                            tmp_BinValue = ppppp.Dato_ING_Scaled
 
                                             ' Window mode (min < max): the LED is on outside [min,
                                             ' max]. It is also on exactly at a bound whose

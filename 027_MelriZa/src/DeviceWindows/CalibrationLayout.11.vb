@@ -7,7 +7,7 @@ Partial Friend Class CalibrationLayout
         Dim AllNotReadable As Integer = 0
 
         Dim Attese As Integer = 0
-        For Each TmpCtrlWin As RenveRix.CtrlWinClass In AppContext.AppState.ControlList
+        For Each TmpCtrlWin As TalvaLor.CtrlWinClass In AppContext.AppState.ControlList
             If TmpCtrlWin.windowindex <> Me.WindowIndex Then GoTo SuccElement
             If TmpCtrlWin.CtrlAggiornabile = False Then GoTo SuccElement
             '21/05/26
@@ -75,7 +75,7 @@ SuccElement:
         End If
     End Function
     Public Function AllControlsReadable(ByVal pTestoCommento As String) As Boolean
-        Dim TmpCtrlWin As RenveRix.CtrlWinClass
+        Dim TmpCtrlWin As TalvaLor.CtrlWinClass
         For Each TmpCtrlWin In AppContext.AppState.ControlList
             If TmpCtrlWin.windowindex <> Me.WindowIndex Then GoTo SuccElement
             ' Unlike ReadWindowControls, this filter is compared case-sensitively with the
@@ -136,7 +136,7 @@ SuccElement:
         Return TotiResult
     End Function
     'ricerca commid in mitabella, ritorna elemento 0 in caso di richiesta commenti senza DevaddressID
-    Public Function FindDeviceIndex(ByVal pCtrlWin As RenveRix.CtrlWinClass) As Integer
+    Public Function FindDeviceIndex(ByVal pCtrlWin As TalvaLor.CtrlWinClass) As Integer
         Dim DistinctCommentUB As Integer = UBound(StatusRows)
         Dim I As Integer
         ' The scan includes placeholder row 0 and uses exact, case-sensitive matching. The first
@@ -293,7 +293,7 @@ SuccElement:
                             ' Only the first control of this window decides. Type 104 or 105 marks
                             ' a closed cycle and anything else an open one. If the window holds no
                             ' control, both flags stay False and the clock images are not set.
-                            For Each TmpCtrlWin As RenveRix.CtrlWinClass In AppContext.AppState.ControlList
+                            For Each TmpCtrlWin As TalvaLor.CtrlWinClass In AppContext.AppState.ControlList
                                 If TmpCtrlWin.windowindex = Me.WindowIndex Then
                                     Select Case TmpCtrlWin.tipo
                                         Case 104, 105
@@ -339,7 +339,7 @@ SuccElement:
                 Select Case AppContext.AppState.FormStates(Me.WindowIndex).Sottomodalita_comunicazione
                     Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE
                         If AppContext.AppState.FormStates(Me.WindowIndex).QuantitaOggettiFinestra > 0 Then
-                            For Each TmpCtrlWin As RenveRix.CtrlWinClass In AppContext.AppState.ControlList
+                            For Each TmpCtrlWin As TalvaLor.CtrlWinClass In AppContext.AppState.ControlList
                                 If TmpCtrlWin.windowindex = Me.WindowIndex Then
                                     Select Case TmpCtrlWin.tipo
                                         Case 104, 105
@@ -373,7 +373,7 @@ SuccElement:
         End If
 
     End Sub
-    Public Sub PositionHighlight(ByVal pCtrlWin As RenveRix.CtrlWinClass)
+    Public Sub PositionHighlight(ByVal pCtrlWin As TalvaLor.CtrlWinClass)
         Dim Tmp_xyB, Tmp_xyC As CalibrationLayout.BoxBounds
 
         ' While the box is hidden, Tmp_xyB keeps its default values, so the comparison below
@@ -544,8 +544,8 @@ SuccElement:
         AddHandler _valueSlider.LostFocus, AddressOf OnSliderLostFocus
 
         'array cache
-        EditedControl = New RenveRix.CtrlWinClass
-        Dim TmpCtrlWin As RenveRix.CtrlWinClass
+        EditedControl = New TalvaLor.CtrlWinClass
+        Dim TmpCtrlWin As TalvaLor.CtrlWinClass
         For Each TmpCtrlWin In AppContext.AppState.ControlList
             If TmpCtrlWin.windowindex = Me.WindowIndex Then
                 BuildControl(TmpCtrlWin.MyKeyInCollection)

@@ -1,4 +1,4 @@
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports Nevron.Chart.WinForm
 Imports MelriZa
 Imports Common.WindowManager

@@ -12,7 +12,7 @@ Partial Friend Class CalibrationLayout
 	''' win, so the order of the blocks decides the final state.
 	''' </summary>
 	Public Sub UpdateContextMenu()
-		Dim currWin As RenveRix.CtrlWinClass
+		Dim currWin As TalvaLor.CtrlWinClass
 		Dim MultipleSelection_w_DB_Objects As Boolean
 
 		' The flag becomes True when an updatable control of this window is selected, or is of

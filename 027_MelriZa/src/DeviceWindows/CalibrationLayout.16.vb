@@ -45,7 +45,7 @@ Partial Friend Class CalibrationLayout
                 PickColor()
                 Exit Sub
             Case "WINEDITOR_POPUP_SELECTALL"
-                Dim ctrl As RenveRix.CtrlWinClass
+                Dim ctrl As TalvaLor.CtrlWinClass
                 For Each ctrl In AppState.WindowCollection
                     If ctrl.windowindex = WindowIndex Then
                         ctrl.Selected = True
@@ -66,7 +66,7 @@ Partial Friend Class CalibrationLayout
                     Case Else
                         selectString = FormManager.SelectedWindow.VarAddressAndSize.VarSource.FactoryName
                 End Select
-                Dim ctrl As RenveRix.CtrlWinClass
+                Dim ctrl As TalvaLor.CtrlWinClass
                 Dim testString As String
                 For Each ctrl In AppState.WindowCollection
                     If ctrl.windowindex = WindowIndex Then
@@ -210,7 +210,7 @@ Partial Friend Class CalibrationLayout
     ''' items are then stacked in one column.
     ''' </summary>
     Public Sub LayoutCalibrationWindows()
-        Dim ctrl As RenveRix.CtrlWinClass
+        Dim ctrl As TalvaLor.CtrlWinClass
         Dim ctrlType As Short
         For Each ctrl In AppState.WindowCollection
             If ctrl.windowindex = WindowIndex Then
@@ -223,7 +223,7 @@ Partial Friend Class CalibrationLayout
         Next
 
         Dim posY, posX, startY, maxWidth As Integer
-        Dim item As RenveRix.CtrlWinClass
+        Dim item As TalvaLor.CtrlWinClass
         Dim shownControl As Control
         Dim found As Boolean
         ' Nothing below runs unless something is selected. The log refresh and selection rebuild
@@ -290,7 +290,7 @@ Partial Friend Class CalibrationLayout
     ''' True when this window holds at least one item.
     ''' </summary>
     Public Function HasWindow() As Boolean
-        Dim ctrl As RenveRix.CtrlWinClass
+        Dim ctrl As TalvaLor.CtrlWinClass
         For Each ctrl In AppState.WindowCollection
             If ctrl.windowindex = WindowIndex Then
                 Return True
@@ -303,7 +303,7 @@ Partial Friend Class CalibrationLayout
     ''' True when some item that is not a text item (type 1) has a non-empty full measure name.
     ''' </summary>
     Public Function HasNamedWindow() As Boolean
-        Dim ctrl As RenveRix.CtrlWinClass
+        Dim ctrl As TalvaLor.CtrlWinClass
         For Each ctrl In AppState.WindowCollection
             If ctrl.windowindex = WindowIndex Then
                 If (Not ctrl.tipo = 1) Then
@@ -321,7 +321,7 @@ Partial Friend Class CalibrationLayout
     ''' </summary>
     Public Function HasSelectedOfType(ByVal ctrlType As Integer) As Boolean
         Dim cont As Integer = 0
-        Dim ctrl As RenveRix.CtrlWinClass
+        Dim ctrl As TalvaLor.CtrlWinClass
         For Each ctrl In AppState.WindowCollection
             If ctrl.windowindex = WindowIndex Then
                 If ctrl.Selected Then

@@ -1,5 +1,5 @@
 Imports CalneZa.CommonModuleAC
-Imports RenveRix
+Imports TalvaLor, DorroLio
 
 Namespace DeviceWindows
     Partial Friend Class CalibrationLayout
@@ -24,7 +24,7 @@ Namespace DeviceWindows
                             If c.CustomAuxiliaryText.ToUpper = "RED" Then
                                 redFound = True
                                 Try
-                                    valueRed = CByte(c.DatoConv)
+                                    valueRed = CByte(c.Dato_ING_Scaled)
                                 Catch ex As System.Exception
                                     SuperDebugPrint(ex.Message)
                                     Return False
@@ -34,7 +34,7 @@ Namespace DeviceWindows
                             If c.CustomAuxiliaryText.ToUpper = "GREEN" Then
                                 greenFound = True
                                 Try
-                                    valueGreen = CByte(c.DatoConv)
+                                    valueGreen = CByte(c.Dato_ING_Scaled)
                                 Catch ex As System.Exception
                                     SuperDebugPrint(ex.Message)
                                     Return False
@@ -43,7 +43,7 @@ Namespace DeviceWindows
                             If c.CustomAuxiliaryText.ToUpper = "BLUE" Then
                                 blueFound = True
                                 Try
-                                    valueBlue = CByte(c.DatoConv)
+                                    valueBlue = CByte(c.Dato_ING_Scaled)
                                 Catch ex As System.Exception
                                     SuperDebugPrint(ex.Message)
                                     Return False
@@ -530,7 +530,7 @@ Namespace DeviceWindows
             If Not _valueSlider.SetSlidingFreedomMinMaxDouble(c) Then
                 isSpecialSlGDM = False
             Else
-                _valueSlider.SetSlidingFreedomValueDouble(c, c.DatoConv)
+                _valueSlider.SetSlidingFreedomValueDouble(c, c.Dato_ING_Scaled)
             End If
             _valueSlider.Visible = isSpecialSlGDM
             _valueSlider.BringToFront()

@@ -1,5 +1,5 @@
 Imports CalneZa.CommonModuleAC
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports MelriZa
 Namespace DeviceWindows
 Partial Friend Class CalibrationLayout
@@ -112,7 +112,7 @@ Partial Friend Class CalibrationLayout
         'nascondo i pulsanti selezionati
         Dim fbut As System.Windows.Forms.Control
         ' The selected controls are hidden, so only the floating box stays in view.
-        For Each win As RenveRix.CtrlWinClass In AppContext.AppState.WindowCollection
+        For Each win As TalvaLor.CtrlWinClass In AppContext.AppState.WindowCollection
             If win.windowindex = WindowIndex Then
                 If win.Selected = True Then
                     fbut = New System.Windows.Forms.Control
@@ -133,7 +133,7 @@ Partial Friend Class CalibrationLayout
         'accendo il rettangolo flottante temporaneo
         Call GetSelectionBounds(mypunto, mywindow, w, H)
 
-        For Each win As RenveRix.CtrlWinClass In AppContext.AppState.WindowCollection
+        For Each win As TalvaLor.CtrlWinClass In AppContext.AppState.WindowCollection
             'se il controllo corrente appartiene alla selezione lo memorizzo con l'offset di spostamento
             If win.Selected = True Then
                 ' These are offsets from the box corner in scaled units. MoveSelectedControls and
@@ -170,7 +170,7 @@ Partial Friend Class CalibrationLayout
 
         Dim fbut As System.Windows.Forms.Control
         Dim esiste As Boolean
-        For Each win As RenveRix.CtrlWinClass In AppContext.AppState.WindowCollection
+        For Each win As TalvaLor.CtrlWinClass In AppContext.AppState.WindowCollection
             If win.windowindex = WindowIndex Then
                 If win.Selected Then
                     'modifico solo i controlli che incontrano le ipotesi correttive
@@ -232,7 +232,7 @@ Partial Friend Class CalibrationLayout
 
         Call GetSelectionBounds(mypunto, mywindow, w, H)
 
-        For Each win As RenveRix.CtrlWinClass In AppContext.AppState.WindowCollection
+        For Each win As TalvaLor.CtrlWinClass In AppContext.AppState.WindowCollection
             'se il controllo corrente appartiene alla selezione lo memorizzo con l'offset di spostamento
             If win.Selected = True Then
                 win.dx_vertice_selezione = win.posx - mypunto * AppContext2.AppContext.pntSizeCorrenteX

@@ -1,6 +1,6 @@
 Imports System.Windows.Forms
 Imports System.Drawing
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports CalneZa
 
 Namespace DeviceWindows

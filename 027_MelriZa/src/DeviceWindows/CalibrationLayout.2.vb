@@ -1,5 +1,5 @@
 Imports AppContext
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports CalneZa
 
 Namespace DeviceWindows
@@ -25,18 +25,18 @@ Namespace DeviceWindows
                     Try
                         ' A parse failure is logged and DatoConv set to 0, but the hex text is
                         ' still returned for display.
-                        b.DatoConv = CalneZa.StringModule.ValEsa("0x" & b.DatoHex_Interpretato)
+                        b.Dato_ING_Scaled = CalneZa.StringModule.ValEsa("0x" & b.DatoHex_Interpretato)
                     Catch ex As Exception
                         Call CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
-                        b.DatoConv = 0
+                        b.Dato_ING_Scaled = 0
                     End Try
                 Case 768 ' aggiunto caso BIN
                     MioDatoSTRING = CalneZa.StringModule.BIN_FROM_HEX(b.DatoHex_Interpretato)
                     Try
-                        b.DatoConv = CalneZa.StringModule.ValEsa("0x" & b.DatoHex_Interpretato)
+                        b.Dato_ING_Scaled = CalneZa.StringModule.ValEsa("0x" & b.DatoHex_Interpretato)
                     Catch ex As Exception
                         Call CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
-                        b.DatoConv = 0
+                        b.Dato_ING_Scaled = 0
                     End Try
                 Case 1024
                     ' String types do not update DatoConv, so it keeps whatever value it held
@@ -46,8 +46,8 @@ Namespace DeviceWindows
                     If b.DtbELFVarType = CalneZa.EvneZa.DatabaseELFVarType.DTB_ELF_FLOAT Then
                         Dim MioDatoFloat As Single = CType(b.ValoreFloatDaDevice, Single)
                         MioDatoFloat = CalneZa.EvneZa.IngOrigToScaledIng_X_Single(MioDatoFloat, b.CustomG1, b.CustomO1, b.CustomG2, b.CustomO2)
-                        b.DatoConv = MioDatoFloat
-                        MioDatoSTRING = CalneZa.StringModule.NUM_to_STRINGA_formato(b.DatoConv, b.CustomFormat)
+                        b.Dato_ING_Scaled = MioDatoFloat
+                        MioDatoSTRING = CalneZa.StringModule.NUM_to_STRINGA_formato(b.Dato_ING_Scaled, b.CustomFormat)
                     Else
                         Dim MioDatoDouble As Double = b.ValoreBinarioDaDevice_positivo
                         Dim MazZ As Double = 0
@@ -66,8 +66,8 @@ Namespace DeviceWindows
                         Else
                             MioDatoDouble = 0
                         End If
-                        b.DatoConv = MioDatoDouble
-                        MioDatoSTRING = CalneZa.StringModule.NUM_to_STRINGA_formato(b.DatoConv, b.CustomFormat)
+                        b.Dato_ING_Scaled = MioDatoDouble
+                        MioDatoSTRING = CalneZa.StringModule.NUM_to_STRINGA_formato(b.Dato_ING_Scaled, b.CustomFormat)
                     End If
             End Select
             FormatHexValue = MioDatoSTRING

@@ -7,7 +7,7 @@ Imports CalibrationWriter
 Imports ChannelLogging
 Imports Descriptors
 Imports UiServices
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports CalneZa
 
 Namespace DeviceWindows

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Threading
 Imports MelriZa
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports CalneZa
 Imports CalneZa.DBprj
 Imports MelriZa.DisplayFormStateClass
@@ -222,8 +222,8 @@ Partial Class CalibrationLayout
             End If
             ' DatoConv and t1 carry the round-tripped value, not the typed one, so the caller can
             ' show the quantized figure.
-            mioctrl.DatoConv = traducivp
-            t1 = NUM_to_STRINGA_formato(mioctrl.DatoConv, mioctrl.CustomFormat)
+            mioctrl.Dato_ING_Scaled = traducivp
+            t1 = NUM_to_STRINGA_formato(mioctrl.Dato_ING_Scaled, mioctrl.CustomFormat)
         ElseIf mioctrl.CustomConversionANDType = DBprj.CustomConversionType.ANDS Then
             strtmp = Trim(ff)
             ' Needs "0x" plus at least one hex digit, so at least 3 characters.
@@ -393,8 +393,8 @@ Partial Class CalibrationLayout
                                 Return False
                             End If
                         End If
-                        mioctrl.DatoConv = traducivp2
-                        t1 = NUM_to_STRINGA_formato(mioctrl.DatoConv, mioctrl.CustomFormat)
+                        mioctrl.Dato_ING_Scaled = traducivp2
+                        t1 = NUM_to_STRINGA_formato(mioctrl.Dato_ING_Scaled, mioctrl.CustomFormat)
                     End If
                 End If
         End Select

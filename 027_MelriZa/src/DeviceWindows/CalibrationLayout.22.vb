@@ -1,5 +1,5 @@
 Imports CalneZa
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports MelriZa
 
 Namespace DeviceWindows
@@ -130,7 +130,7 @@ Finish:
 		AppContext2.AppContext.PollingEnabled = wasPolling
 	End Sub
 
-	Public Sub HideHighlight(ByVal item As RenveRix.CtrlWinClass)
+	Public Sub HideHighlight(ByVal item As TalvaLor.CtrlWinClass)
 		Me.HighlightBox.Visible = False
 	End Sub
 

@@ -26,7 +26,7 @@ Partial Friend Class CalibrationLayout
             'QUI PUO CAPITARE UN ERRORE CON DEVICE DIVERSI
 
             'QUESTO SERVE ANCHE PER IMPOSTARE LA RIGA PER AGGIUNGERE NODI
-            RenveRix.DeviceProperties.GetMainDevicePropertiesByDeviceIndex(AppContext2.AppContext.GWdR3Z4cPG, AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj, MessageDispatcher.CommunicationModes.onRfBkIZ33, AppContext.AppState.MainVariable, SomethingChangedFromAcquisition, True, True, AppContext.AppState.ds7nxjLEy9(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppContext.AppState.ds7nxjLEy9(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, ErrMessage, AppContext.AppState.ds7nxjLEy9(WindowIndex).Base.IndiceDevice_full)
+            TalvaLor.DeviceProperties.GetMainDevicePropertiesByDeviceIndex(AppContext2.AppContext.GWdR3Z4cPG, AppContext2.AppContext.aOLhzgyVoX(0).ECTCommObj, MessageDispatcher.CommunicationModes.onRfBkIZ33, AppContext.AppState.MainVariable, SomethingChangedFromAcquisition, True, True, AppContext.AppState.ds7nxjLEy9(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppContext.AppState.ds7nxjLEy9(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, ErrMessage, AppContext.AppState.ds7nxjLEy9(WindowIndex).Base.IndiceDevice_full)
 
             Common.WindowManager.mQhGZhmyVL(AppContext.AppState.ds7nxjLEy9(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
 
@@ -47,7 +47,7 @@ Partial Friend Class CalibrationLayout
 
 
             Dim MaxWitdhofAllControls As Integer = 0
-            Dim MyCtrlWin As RenveRix.CtrlWinClass
+            Dim MyCtrlWin As TalvaLor.CtrlWinClass
             ' Only controls whose windowindex matches this window are loaded and positioned.
             For Each MyCtrlWin In AppContext.AppState.SWtmKJTMXC
                 If (MyCtrlWin.windowindex = WindowIndex) Then

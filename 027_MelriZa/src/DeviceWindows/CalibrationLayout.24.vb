@@ -14,7 +14,7 @@ Partial Friend Class CalibrationLayout
             Select Case AppContext.AppState.WindowStates(WindowIndex).Sottomodalita_comunicazione
                 Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE
                     If AppContext.AppState.WindowStates(WindowIndex).QuantitaOggettiFinestra > 0 Then
-                        For Each win As RenveRix.CtrlWinClass In AppContext.AppState.WindowControls
+                        For Each win As TalvaLor.CtrlWinClass In AppContext.AppState.WindowControls
                             If win.windowindex = WindowIndex Then
                                 Select Case win.tipo
                                     Case 104, 105
@@ -42,7 +42,7 @@ Partial Friend Class CalibrationLayout
     ''' Applies the result to the control and also returns it. A disabled command, or a call with
     ''' aggiorna_gui set, always gives Undefined.
     ''' </summary>
-    Public Function GetCommandState(ByVal win As RenveRix.CtrlWinClass, ByVal datohex As String, ByVal aggiorna_gui As Boolean) As BitOperation
+    Public Function GetCommandState(ByVal win As TalvaLor.CtrlWinClass, ByVal datohex As String, ByVal aggiorna_gui As Boolean) As BitOperation
 
         If win.CommandEnabled = False Then
             Me.ApplyCommandState(win, BitOperation.Undefined)
@@ -128,7 +128,7 @@ Partial Friend Class CalibrationLayout
         Me.HideHighlight()
     End Sub
 
-    Public Function BuildDisplayFormat(ByVal win As RenveRix.CtrlWinClass) As String
+    Public Function BuildDisplayFormat(ByVal win As TalvaLor.CtrlWinClass) As String
         Dim out As String = ""
         Dim tipo = win.tipo
         Select Case win.CustomConversionANDType

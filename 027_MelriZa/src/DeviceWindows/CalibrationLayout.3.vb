@@ -1,5 +1,5 @@
 Imports MelriZa
-Imports RenveRix
+Imports TalvaLor, DorroLio
 
 Namespace DeviceWindows
 

@@ -1,5 +1,5 @@
 Imports DevComponents.Instrumentation
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports CalneZa
 Imports MelriZa
 Imports AppContext

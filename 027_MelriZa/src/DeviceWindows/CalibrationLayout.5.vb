@@ -6,7 +6,7 @@ Partial Friend Class CalibrationLayout
     ''' nothing unless force is True. Colour indices outside 0 to 5 leave the image unchanged, but
     ''' LedCondition is still updated.
     ''' </summary>
-    Public Sub UpdateLedImage(ByVal ctrl As RenveRix.CtrlWinClass, ByVal turnOn As Boolean, ByVal force As Boolean)
+    Public Sub UpdateLedImage(ByVal ctrl As TalvaLor.CtrlWinClass, ByVal turnOn As Boolean, ByVal force As Boolean)
         Dim led As MelriZa.Controllo_tipo_led
         Dim found As Boolean
         If turnOn = True Then 'accendi il led
@@ -54,7 +54,7 @@ Partial Friend Class CalibrationLayout
     ''' Draws the lit image only when LedCondition is False. It is the same as UpdateLedImage with
     ''' turnOn True and no force.
     ''' </summary>
-    Public Sub SetLedOn(ByVal ctrl As RenveRix.CtrlWinClass)
+    Public Sub SetLedOn(ByVal ctrl As TalvaLor.CtrlWinClass)
         Dim found As Boolean
         Dim led As MelriZa.Controllo_tipo_led
 
@@ -83,7 +83,7 @@ Partial Friend Class CalibrationLayout
     ''' <summary>
     ''' Draws the unlit image only when LedCondition is True.
     ''' </summary>
-    Public Sub SetLedOff(ByVal ctrl As RenveRix.CtrlWinClass)
+    Public Sub SetLedOff(ByVal ctrl As TalvaLor.CtrlWinClass)
         Dim found As Boolean
         Dim led As MelriZa.Controllo_tipo_led
 
@@ -114,7 +114,7 @@ Partial Friend Class CalibrationLayout
     ''' Changing the colour always redraws the LED in its off image, whatever its previous state,
     ''' and LedCondition ends False. Setting the same colour again changes nothing.
     ''' </summary>
-    Public Sub SetLedColor(ByVal ctrl As RenveRix.CtrlWinClass, ByVal colorIndex As Short)
+    Public Sub SetLedColor(ByVal ctrl As TalvaLor.CtrlWinClass, ByVal colorIndex As Short)
         Dim led As MelriZa.Controllo_tipo_led
         Dim found As Boolean
 
@@ -124,7 +124,7 @@ Partial Friend Class CalibrationLayout
             Me.UpdateLedImage(ctrl, False, True)
         End If
     End Sub
-    Public Sub SetLedSize(ByVal ctrl As RenveRix.CtrlWinClass, ByVal size As Integer)
+    Public Sub SetLedSize(ByVal ctrl As TalvaLor.CtrlWinClass, ByVal size As Integer)
         Dim led As MelriZa.Controllo_tipo_led
         Dim found As Boolean = False
         Dim newSize As System.Drawing.Size
@@ -136,7 +136,7 @@ Partial Friend Class CalibrationLayout
             led.MyLed.Size = newSize
         End If
     End Sub
-    Public Sub SetGaugeSize(ByVal ctrl As RenveRix.CtrlWinClass, ByVal size As Integer)
+    Public Sub SetGaugeSize(ByVal ctrl As TalvaLor.CtrlWinClass, ByVal size As Integer)
         Dim gauge As MelriZa.Controllo_tipo_Gauge
         Dim found As Boolean = False
         Dim newSize As System.Drawing.Size
@@ -152,7 +152,7 @@ Partial Friend Class CalibrationLayout
     ''' Types 2, 11 and 103 colour the value field, types 1 and 110 colour the title, and other
     ''' types are ignored. The same mapping applies in SetBackColor.
     ''' </summary>
-    Public Sub SetForeColor(ByVal ctrl As RenveRix.CtrlWinClass, _
+    Public Sub SetForeColor(ByVal ctrl As TalvaLor.CtrlWinClass, _
                           ByVal colorValue As Integer)
         Dim found As Boolean
         Dim color As System.Drawing.Color
@@ -179,7 +179,7 @@ Partial Friend Class CalibrationLayout
 
     End Sub
 
-    Public Sub SetBackColor(ByVal ctrl As RenveRix.CtrlWinClass, ByVal colorValue As Integer)
+    Public Sub SetBackColor(ByVal ctrl As TalvaLor.CtrlWinClass, ByVal colorValue As Integer)
         Dim found As Boolean
         Dim color As System.Drawing.Color
         Dim pot As MelriZa.Controllo_tipo_potenziometro
@@ -210,7 +210,7 @@ Partial Friend Class CalibrationLayout
     ''' Type 5 and unlisted types are ignored. For types 2, 11 and 103, the auxiliary text takes the
     ''' same colour as the title. The same mapping applies in SetTitleBackColor.
     ''' </summary>
-    Public Sub SetTitleForeColor(ByVal ctrl As RenveRix.CtrlWinClass, _
+    Public Sub SetTitleForeColor(ByVal ctrl As TalvaLor.CtrlWinClass, _
                           ByVal colorValue As Integer)
         Dim found As Boolean
         Dim color As System.Drawing.Color
@@ -239,7 +239,7 @@ Partial Friend Class CalibrationLayout
 
     End Sub
 
-    Public Sub SetTitleBackColor(ByVal ctrl As RenveRix.CtrlWinClass, ByVal colorValue As Integer)
+    Public Sub SetTitleBackColor(ByVal ctrl As TalvaLor.CtrlWinClass, ByVal colorValue As Integer)
         Dim found As Boolean
         Dim color As System.Drawing.Color
         Dim pot As MelriZa.Controllo_tipo_potenziometro
@@ -271,7 +271,7 @@ Partial Friend Class CalibrationLayout
     ''' <summary>
     ''' Returns 0 for types that have no title handled here.
     ''' </summary>
-    Public Function GetTitleWidth(ByVal ctrl As RenveRix.CtrlWinClass) As Long
+    Public Function GetTitleWidth(ByVal ctrl As TalvaLor.CtrlWinClass) As Long
         Dim found As Boolean
         Dim pot As MelriZa.Controllo_tipo_potenziometro
         Dim dump As MelriZa.Controllo_tipo_memorydump
@@ -308,7 +308,7 @@ Partial Friend Class CalibrationLayout
     ''' 17. For example, headers 40, first 60, last 50, cap 4 and 6 columns give 40 + 60 + 50 * 3 +
     ''' 17 = 267. The grid needs at least one column. Types other than 6 return 0.
     ''' </summary>
-    Public Function GetGridWidth(ByVal ctrl As RenveRix.CtrlWinClass) As Integer
+    Public Function GetGridWidth(ByVal ctrl As TalvaLor.CtrlWinClass) As Integer
         Dim found As Boolean
         Dim pot As MelriZa.Controllo_tipo_potenziometro
 
@@ -334,7 +334,7 @@ Partial Friend Class CalibrationLayout
     ''' sequence, type 6, slider 3 and caption " Speed " gives "~»Speed - P3". Types other than 6,
     ''' 2, 11 and 103 return an empty string.
     ''' </summary>
-    Public Function BuildDisplayText(ByVal ctrl As RenveRix.CtrlWinClass, _
+    Public Function BuildDisplayText(ByVal ctrl As TalvaLor.CtrlWinClass, _
                                ByVal caption As String) As String
 
         Dim suffix As String = ""
@@ -388,13 +388,13 @@ Partial Friend Class CalibrationLayout
     ''' The key must exist and refer to a measure control, otherwise the lookup or cast throws. The
     ''' same applies to SetValueText and GetAuxiliaryText.
     ''' </summary>
-    Public Function GetValueText(ByVal ctrl As RenveRix.CtrlWinClass) As String
+    Public Function GetValueText(ByVal ctrl As TalvaLor.CtrlWinClass) As String
 
         Return CType(ControlsByKey(ctrl.MyKeyInCollection), MelriZa.Controllo_tipo_misura).MyValueText
 
     End Function
 
-    Public Sub SetValueText(ByVal ctrl As RenveRix.CtrlWinClass, _
+    Public Sub SetValueText(ByVal ctrl As TalvaLor.CtrlWinClass, _
                           ByVal text As String)
 
         CType(ControlsByKey(ctrl.MyKeyInCollection), MelriZa.Controllo_tipo_misura).MyValueText = text
@@ -402,7 +402,7 @@ Partial Friend Class CalibrationLayout
 
     End Sub
 
-    Public Function GetAuxiliaryText(ByVal ctrl As RenveRix.CtrlWinClass) As String
+    Public Function GetAuxiliaryText(ByVal ctrl As TalvaLor.CtrlWinClass) As String
 
         Return CType(ControlsByKey(ctrl.MyKeyInCollection), MelriZa.Controllo_tipo_misura).MyAuxiliaryText.Text
 
@@ -411,7 +411,7 @@ Partial Friend Class CalibrationLayout
     ''' <summary>
     ''' Nothing happens when the key does not resolve to a control.
     ''' </summary>
-    Public Sub SetToolTipText(ByVal ctrl As RenveRix.CtrlWinClass, _
+    Public Sub SetToolTipText(ByVal ctrl As TalvaLor.CtrlWinClass, _
                           ByVal text As String)
         Dim found As Boolean
         Dim target As System.Windows.Forms.Control
@@ -445,7 +445,7 @@ Partial Friend Class CalibrationLayout
     ''' The key must refer to a potentiometer. The limits are written as given, with no check that
     ''' minValue is below maxValue.
     ''' </summary>
-    Public Sub SetScaleRange(ByVal ctrl As RenveRix.CtrlWinClass, _
+    Public Sub SetScaleRange(ByVal ctrl As TalvaLor.CtrlWinClass, _
                           ByVal minValue As Double, _
                           ByVal maxValue As Double)
         Dim pot As MelriZa.Controllo_tipo_potenziometro
@@ -461,7 +461,7 @@ Partial Friend Class CalibrationLayout
     ''' Focus ends on the cursor, because it is focused after its container. Failures are only
     ''' logged, never raised.
     ''' </summary>
-    Public Sub FocusControl(ByVal ctrl As RenveRix.CtrlWinClass)
+    Public Sub FocusControl(ByVal ctrl As TalvaLor.CtrlWinClass)
 
         Try
             CType(ControlsByKey(ctrl.MyKeyInCollection), MelriZa.Controllo_tipo_potenziometro).Focus()
@@ -475,7 +475,7 @@ Partial Friend Class CalibrationLayout
     ''' <summary>
     ''' Nothing happens when the key is missing.
     ''' </summary>
-    Public Sub SetUserChangeAllowed(ByVal ctrl As RenveRix.CtrlWinClass, _
+    Public Sub SetUserChangeAllowed(ByVal ctrl As TalvaLor.CtrlWinClass, _
                           ByVal allowed As Boolean)
         If ControlsByKey.Contains(ctrl.MyKeyInCollection) Then
             CType(ControlsByKey(ctrl.MyKeyInCollection), MelriZa.Controllo_tipo_potenziometro).MyCursor.LinearScales(0).Pointers(ControlTypes.DataBinder.MainPointer).AllowUserChange = allowed
@@ -486,7 +486,7 @@ Partial Friend Class CalibrationLayout
     ''' Returns the main pointer value, clamped to the scale's own MinValue and MaxValue. These are
     ''' the range set by SetScaleRange, not the device limits.
     ''' </summary>
-    Public Function GetPointerValue(ByVal ctrl As RenveRix.CtrlWinClass) As Double
+    Public Function GetPointerValue(ByVal ctrl As TalvaLor.CtrlWinClass) As Double
         Dim value As Double
         Dim minValue As Double
         Dim maxValue As Double
@@ -509,7 +509,7 @@ Partial Friend Class CalibrationLayout
     ''' also stores the shown value in PotCursorCurrentValue. Values inside the limits get a light
     ''' green pointer; clamped values get a grey one. Both keep a MidnightBlue border.
     ''' </summary>
-    Public Sub SetPointerValue(ByVal ctrl As RenveRix.CtrlWinClass, ByVal value As Double)
+    Public Sub SetPointerValue(ByVal ctrl As TalvaLor.CtrlWinClass, ByVal value As Double)
         Dim minLimit As Double
         Dim maxLimit As Double
         Dim rounded As Long
@@ -577,7 +577,7 @@ Partial Friend Class CalibrationLayout
     ''' positive limit is passed along with the full-scale value for that width. For example, 2
     ''' bytes gives 256^2 - 1 = 65535.
     ''' </summary>
-    Public Function GetMinLimit(ByVal ctrl As RenveRix.CtrlWinClass) As Double
+    Public Function GetMinLimit(ByVal ctrl As TalvaLor.CtrlWinClass) As Double
         Dim byteCount As Integer
         Dim limit As Double
 
@@ -592,7 +592,7 @@ Partial Friend Class CalibrationLayout
     ''' <summary>
     ''' Same width lookup and signed handling as GetMinLimit, applied to the stored maximum.
     ''' </summary>
-    Public Function GetMaxLimit(ByVal ctrl As RenveRix.CtrlWinClass) As Double
+    Public Function GetMaxLimit(ByVal ctrl As TalvaLor.CtrlWinClass) As Double
         Dim byteCount As Integer
         Dim limit As Double
 

@@ -2,7 +2,7 @@ Option Strict On
 Option Explicit On
 Imports CalneZa
 Imports CalneZa.CommonModuleAC
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports DevComponents.Instrumentation
 Imports MelriZa
 Namespace DeviceWindows

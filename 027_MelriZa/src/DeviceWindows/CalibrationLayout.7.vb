@@ -1,4 +1,4 @@
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports CalneZa.EvneZa
 Imports MelriZa
 
@@ -14,7 +14,7 @@ Partial Friend Class CalibrationLayout
     ''' with the database first. m is passed to the memory dump refresh. j is passed ByRef to the
     ''' calibration array refresh, which may set it.
     ''' </summary>
-    Public Sub ArrangeControl(ByVal b As Boolean, ByRef e As RenveRix.CtrlWinClass, Optional ByVal i As Integer = -1, Optional ByRef j As Boolean = False, Optional ByVal k As Boolean = True, Optional ByVal m As Boolean = True)
+    Public Sub ArrangeControl(ByVal b As Boolean, ByRef e As TalvaLor.CtrlWinClass, Optional ByVal i As Integer = -1, Optional ByRef j As Boolean = False, Optional ByVal k As Boolean = True, Optional ByVal m As Boolean = True)
         Dim TempControlPresente As Boolean
         Dim TextHt As Integer
         Dim vTextWd As Integer

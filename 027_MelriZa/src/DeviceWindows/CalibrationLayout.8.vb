@@ -14,7 +14,7 @@ Imports System.Drawing
 
 Imports System.Data
 Imports CalneZa
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports MelriZa
 Imports AppContext
 

@@ -357,7 +357,7 @@ Friend Partial Class CalibrationLayout
     ''' status.
     ''' </summary>
     Public Sub ResetSwitches()
-        Dim ctrd As RenveRix.CtrlWinClass
+        Dim ctrd As TalvaLor.CtrlWinClass
         For Each ctrd In AppContext.AppState.ControlWindows
             If ctrd.windowindex = WindowIndex Then
                 Select Case ctrd.tipo

@@ -1,4 +1,4 @@
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports CalneZa
 Imports CalneZa.CommonModuleAC
 

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports DevComponents.DotNetBar.SuperGrid
 Imports MelriZa
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports CalneZa
 Imports CalneZa.CommonModuleAC
 Imports CalneZa.StringModule
@@ -477,19 +477,19 @@ Partial Friend Class CalibrationLayout
                 ' If the hex cannot be parsed, DatoConv falls back to 0, but the "0x" text is
                 ' still returned for display.
                 Try
-                    ctrl.DatoConv = ValEsa("0x" & ctrl.DatoHex_Interpretato)
+                    ctrl.Dato_ING_Scaled = ValEsa("0x" & ctrl.DatoHex_Interpretato)
                 Catch ex As Exception
                     SuperDebugPrint(ex.Message)
-                    ctrl.DatoConv = 0
+                    ctrl.Dato_ING_Scaled = 0
                 End Try
 
             Case 768
                 result = BIN_FROM_HEX(ctrl.DatoHex_Interpretato)
                 Try
-                    ctrl.DatoConv = ValEsa("0x" & ctrl.DatoHex_Interpretato)
+                    ctrl.Dato_ING_Scaled = ValEsa("0x" & ctrl.DatoHex_Interpretato)
                 Catch ex As Exception
                     SuperDebugPrint(ex.Message)
-                    ctrl.DatoConv = 0
+                    ctrl.Dato_ING_Scaled = 0
                 End Try
 
             Case 1024
@@ -505,8 +505,8 @@ Partial Friend Class CalibrationLayout
                     ' float instead of to the binary value.
                     floatValue = IngOrigToScaledIng_X_Single(floatValue, ctrl.CustomG1, ctrl.CustomO1, ctrl.CustomG2, ctrl.CustomO2)
 
-                    ctrl.DatoConv = floatValue
-                    result = NUM_to_STRINGA_formato(ctrl.DatoConv, ctrl.CustomFormat)
+                    ctrl.Dato_ING_Scaled = floatValue
+                    result = NUM_to_STRINGA_formato(ctrl.Dato_ING_Scaled, ctrl.CustomFormat)
 
                 Else
                     Dim valoreBinarioLetto_double As Double
@@ -539,8 +539,8 @@ Partial Friend Class CalibrationLayout
                     Else
                         valoreBinarioLetto_double = 0
                     End If
-                    ctrl.DatoConv = valoreBinarioLetto_double
-                    result = NUM_to_STRINGA_formato(ctrl.DatoConv, ctrl.CustomFormat)
+                    ctrl.Dato_ING_Scaled = valoreBinarioLetto_double
+                    result = NUM_to_STRINGA_formato(ctrl.Dato_ING_Scaled, ctrl.CustomFormat)
 
                 End If
         End Select

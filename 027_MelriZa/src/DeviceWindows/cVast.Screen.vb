@@ -5,7 +5,7 @@ Partial Friend Class CalibrationLayout
 
 
 	'cambia orientamento e configurazione handle:
-	Public Sub SetOrientation(ByVal ctrl As RenveRix.CtrlWinClass, ByVal orientation As Integer)
+	Public Sub SetOrientation(ByVal ctrl As TalvaLor.CtrlWinClass, ByVal orientation As Integer)
 		' In PC_480_272 mode, orientation 1 is forced to 0 unless a linked table exists and its
 		' map is shown. And/Or here do not short-circuit, so both checks always run.
 		If GetDisplayMode() = Common.WindowManager.Compact.PC_480_272 And (Not ControlValidation.BitMaskHelper.HasLinkedTable(ctrl) Or Not ctrl.StoreMapVisibility) Then
@@ -63,22 +63,22 @@ Partial Friend Class CalibrationLayout
 			ApplyLayoutMode(ctrl, True)
 		End If
 	End Sub
-	Public Function GetOrientation(ByVal ctrl As RenveRix.CtrlWinClass) As Integer
+	Public Function GetOrientation(ByVal ctrl As TalvaLor.CtrlWinClass) As Integer
 		Dim found As Boolean
 		Dim pot As MelriZa.Controllo_tipo_potenziometro = GetPotentiometer(ctrl.MyKeyInCollection, found)
 		Return pot.MyCursor.LinearScales.Item(0).Orientation
 	End Function
-	Public Sub ApplyLayoutMode(ByVal ctrl As RenveRix.CtrlWinClass, ByVal vertical As Boolean)
+	Public Sub ApplyLayoutMode(ByVal ctrl As TalvaLor.CtrlWinClass, ByVal vertical As Boolean)
 		Dim found As Boolean
 		Dim pot As MelriZa.Controllo_tipo_potenziometro = GetPotentiometer(ctrl.MyKeyInCollection, found)
 
 	End Sub
-	Public Function HasPotentiometer(ByVal ctrl As RenveRix.CtrlWinClass) As Boolean
+	Public Function HasPotentiometer(ByVal ctrl As TalvaLor.CtrlWinClass) As Boolean
 		Dim found As Boolean
 		Dim pot As MelriZa.Controllo_tipo_potenziometro = GetPotentiometer(ctrl.MyKeyInCollection, found)
 		Return True
 	End Function
-	Public Sub ApplyWidthLayout(ByVal ctrl As RenveRix.CtrlWinClass, ByVal pot As MelriZa.Controllo_tipo_potenziometro)
+	Public Sub ApplyWidthLayout(ByVal ctrl As TalvaLor.CtrlWinClass, ByVal pot As MelriZa.Controllo_tipo_potenziometro)
 		If pot Is Nothing Then Exit Sub
 		Dim compactWidth As Integer = 0
 		If GetDisplayMode() = Common.WindowManager.Compact.PC_480_272 Then

@@ -1,5 +1,5 @@
 Imports CalneZa
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports RemotableInterfaceLib
 Imports MelriZa
 Imports AppConfig
@@ -1996,7 +1996,7 @@ nosave:
 
 				With CtrlWin
 
-					correction = .DatoConv
+					correction = .Dato_ING_Scaled
 					deviceRaw = CInt(.ValoreBinarioDaDevice_positivo)
 
 					If c > 0 Or r > 0 Then

@@ -1,4 +1,4 @@
-Imports RenveRix
+Imports TalvaLor, DorroLio
 
 Namespace App.Shared
 Module SharedState

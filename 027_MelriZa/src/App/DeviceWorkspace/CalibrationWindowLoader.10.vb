@@ -1,5 +1,5 @@
-Imports RenveRix
-Imports RenveRix.EFIDbModule
+Imports TalvaLor, DorroLio
+Imports DorroLio.EFIDbModule
 Imports CalneZa
 
 Namespace App.DeviceWorkspace
@@ -576,12 +576,12 @@ Partial Module CalibrationWindowLoader
     '------------------------------------------------------------------------------------------------------------------------------
     Public Sub ResetDatabasePassword(ByVal FileName As String, ByVal nuova_parola_dentro_file_dati As String)
         ' passwd starts empty. [ReadOnly] is never assigned, so False is passed to EFIDbOpen.
-        Dim Db_Connection As RenveRix.EFITBaseNET
+        Dim Db_Connection As DorroLio.EFITBaseNET
         Dim [ReadOnly] As Boolean
         Dim passwd As String = ""
 
 
-        Db_Connection = New RenveRix.EFITBaseNET
+        Db_Connection = New DorroLio.EFITBaseNET
         EFIDbOpen(Db_Connection, FileName, [ReadOnly], passwd, False, False)
         Db_Connection.EFIDtbSetNewParola(passwd, nuova_parola_dentro_file_dati)
         Db_Connection.Dispose()

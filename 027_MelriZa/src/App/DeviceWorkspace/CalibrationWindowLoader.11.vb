@@ -1,6 +1,6 @@
 Imports DevComponents.DotNetBar
 Imports MelriZa
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports CalneZa
 
 Namespace App.DeviceWorkspace

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Nevron.Chart.WinForm
 Imports System.Runtime.InteropServices
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports CalneZa
 Imports MelriZa
 Imports AppData

@@ -6,7 +6,7 @@ Partial Module CalibrationWindowLoader
         Dim conta As Integer = 0
         Dim max As Integer = 0
 
-        For Each buf As RenveRix.CtrlWinClass In AppData.ApplicationState.ControlList
+        For Each buf As TalvaLor.CtrlWinClass In AppData.ApplicationState.ControlList
             If buf.windowindex = indicewin Then
                 If buf.CtrlAggiornabile Then
                     ' A zero order is replaced by the control's ID before counting, so max and the
@@ -19,10 +19,10 @@ Partial Module CalibrationWindowLoader
         Next
 
 
-        For Each buf As RenveRix.CtrlWinClass In AppData.ApplicationState.ControlList
+        For Each buf As TalvaLor.CtrlWinClass In AppData.ApplicationState.ControlList
             If buf.windowindex = indicewin Then
                 If buf.CtrlAggiornabile Then
-                    For Each buf1 As RenveRix.CtrlWinClass In AppData.ApplicationState.ControlList
+                    For Each buf1 As TalvaLor.CtrlWinClass In AppData.ApplicationState.ControlList
                         If buf1.windowindex = indicewin Then
                             If buf1.CtrlAggiornabile Then
                                 If buf.ID <> buf1.ID Then
@@ -49,7 +49,7 @@ Partial Module CalibrationWindowLoader
             Dim tempVet As New List(Of Integer)
             tempVet.Clear()
 
-            For Each buf As RenveRix.CtrlWinClass In AppData.ApplicationState.ControlList
+            For Each buf As TalvaLor.CtrlWinClass In AppData.ApplicationState.ControlList
                 If buf.windowindex = indicewin Then
                     If buf.CtrlAggiornabile Then tempVet.Add(buf.OrdineScritturaPerLogStoreEChart)
                 End If
@@ -62,7 +62,7 @@ Partial Module CalibrationWindowLoader
             ' they are distinct and at least 1, a+1 never exceeds tempVet(a), so a renumbered
             ' control never matches a later search value.
             For a = 0 To tempVet.Count - 1
-                For Each buf As RenveRix.CtrlWinClass In AppData.ApplicationState.ControlList
+                For Each buf As TalvaLor.CtrlWinClass In AppData.ApplicationState.ControlList
                     If buf.windowindex = indicewin Then
                         If buf.CtrlAggiornabile Then
                             If buf.OrdineScritturaPerLogStoreEChart = tempVet.Item(a) Then
@@ -77,7 +77,7 @@ Partial Module CalibrationWindowLoader
 
     End Sub
 
-    Public Sub LoadControlConfiguration(ByRef Ctrl As RenveRix.CtrlWinClass, _
+    Public Sub LoadControlConfiguration(ByRef Ctrl As TalvaLor.CtrlWinClass, _
                            ByVal RipristinoColoriDatiStatici As Boolean, ByRef vData_Changed As Boolean)
 
         Dim NomeFileDbMis As String = ""
@@ -389,7 +389,7 @@ Partial Module CalibrationWindowLoader
     ''' Reloads the colours from datasetIN on every call, overwriting the shared colours left by any
     ''' earlier database.
     ''' </summary>
-    Public Function ApplyTitleColors(ByVal datasetIN As DataSet, ByRef Ctrl As RenveRix.CtrlWinClass) As Boolean
+    Public Function ApplyTitleColors(ByVal datasetIN As DataSet, ByRef Ctrl As TalvaLor.CtrlWinClass) As Boolean
 
         Dim update As Boolean = False
         LoadDisplayColors(datasetIN)
@@ -408,7 +408,7 @@ Partial Module CalibrationWindowLoader
     End Function
 
 
-    Public Function ApplyValueColors(ByVal datasetIN As DataSet, ByRef Ctrl As RenveRix.CtrlWinClass) As Boolean
+    Public Function ApplyValueColors(ByVal datasetIN As DataSet, ByRef Ctrl As TalvaLor.CtrlWinClass) As Boolean
 
         Dim update As Boolean = False
         LoadDisplayColors(datasetIN)
@@ -451,7 +451,7 @@ Partial Module CalibrationWindowLoader
     Public Function NextControlId(ByVal indicewin As Integer) As Integer
         Dim max As Integer = 0
 
-        For Each Ctrl As RenveRix.CtrlWinClass In AppData.ApplicationState.ControlList
+        For Each Ctrl As TalvaLor.CtrlWinClass In AppData.ApplicationState.ControlList
             If Ctrl.windowindex = indicewin Then
                 If Ctrl.ID > max Then max = Ctrl.ID
             End If
@@ -466,39 +466,39 @@ Partial Module CalibrationWindowLoader
     ''' Adds each missing graph field and appends its name to dtbContrCorr. Returns True if at least
     ''' one field was added. Existing fields are left as they are.
     ''' </summary>
-    Public Function EnsureGraphFields(ByVal TAB_BASE_DTB_WRITABLE As RenveRix.EFITBaseNET, _
+    Public Function EnsureGraphFields(ByVal TAB_BASE_DTB_WRITABLE As DorroLio.EFITBaseNET, _
                                     ByRef dtbContrCorr As List(Of String)) As Boolean
 
         Dim something_changed As Boolean = False
 
         If Not TAB_BASE_DTB_WRITABLE.EFIDtbTableFieldExists("ControlGraphColor", 0) Then
-            TAB_BASE_DTB_WRITABLE.EFIDtbTableAddField("ControlGraphColor", RenveRix.EFIDtbDataType.Longint_, 0)
+            TAB_BASE_DTB_WRITABLE.EFIDtbTableAddField("ControlGraphColor", DorroLio.EFIDtbDataType.Longint_, 0)
             dtbContrCorr.Add("ControlGraphColor")
             something_changed = True
         End If
 
         If Not TAB_BASE_DTB_WRITABLE.EFIDtbTableFieldExists("LowerBound", 0) Then
-            TAB_BASE_DTB_WRITABLE.EFIDtbTableAddField("LowerBound", RenveRix.EFIDtbDataType.Numeric_, 0)
+            TAB_BASE_DTB_WRITABLE.EFIDtbTableAddField("LowerBound", DorroLio.EFIDtbDataType.Numeric_, 0)
             dtbContrCorr.Add("LowerBound")
             something_changed = True
         End If
 
         If Not TAB_BASE_DTB_WRITABLE.EFIDtbTableFieldExists("UpperBound", 0) Then
-            TAB_BASE_DTB_WRITABLE.EFIDtbTableAddField("UpperBound", RenveRix.EFIDtbDataType.Numeric_, 0)
+            TAB_BASE_DTB_WRITABLE.EFIDtbTableAddField("UpperBound", DorroLio.EFIDtbDataType.Numeric_, 0)
             dtbContrCorr.Add("UpperBound")
             something_changed = True
         End If
 
 
         If Not TAB_BASE_DTB_WRITABLE.EFIDtbTableFieldExists("BitSequence", 0) Then
-            TAB_BASE_DTB_WRITABLE.EFIDtbTableAddField("BitSequence", RenveRix.EFIDtbDataType.TextualString_, 255)
+            TAB_BASE_DTB_WRITABLE.EFIDtbTableAddField("BitSequence", DorroLio.EFIDtbDataType.TextualString_, 255)
             dtbContrCorr.Add("BitSequence")
             something_changed = True
         End If
 
 
         If Not TAB_BASE_DTB_WRITABLE.EFIDtbTableFieldExists("BitIndex", 0) Then
-            TAB_BASE_DTB_WRITABLE.EFIDtbTableAddField("BitIndex", RenveRix.EFIDtbDataType.TextualString_, 255)
+            TAB_BASE_DTB_WRITABLE.EFIDtbTableAddField("BitIndex", DorroLio.EFIDtbDataType.TextualString_, 255)
             dtbContrCorr.Add("BitIndex")
             something_changed = True
         End If
@@ -582,10 +582,10 @@ Partial Module CalibrationWindowLoader
         'prima raccogliamo i dlg files presenti nei widget attivi.
         Dim listFound = New Dictionary(Of String, String)
 
-        For Each crtl As RenveRix.CtrlWinClass In AppData.ApplicationState.ControlList
+        For Each crtl As TalvaLor.CtrlWinClass In AppData.ApplicationState.ControlList
             If AppData.ApplicationState.DisplayFormStates(crtl.windowindex).Loaded Then
                 If crtl.CtrlAggiornabile Then
-                    If crtl.tipo <> RenveRix.EFIControlType.StaticData_ Then
+                    If crtl.tipo <> DorroLio.EFIControlType.StaticData_ Then
 
                         Dim mydlg As String = Trim(UCase(crtl.DbMisCompleto_get()))
                         If Not mydlg = "" Then

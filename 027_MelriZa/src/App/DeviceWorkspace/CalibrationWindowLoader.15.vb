@@ -1,6 +1,6 @@
 Imports System.IO
 Imports CalneZa
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports MelriZa
 
 Namespace App.DeviceWorkspace

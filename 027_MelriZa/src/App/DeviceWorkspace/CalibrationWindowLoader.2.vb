@@ -1,6 +1,6 @@
 Imports System.Xml
 Imports MelriZa.DisplayFormStateClass
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports AppData.ApplicationState
 Imports AppConfig
 Imports AppEnvironment
@@ -107,7 +107,7 @@ Namespace App.DeviceWorkspace
 
             ' This is only the first guess at the frozen state. For a .CDB file the key comparison
             ' below can still force it to True. For an XML file it is replaced by TryReadFlags.
-            frozen2 = RenveRix.EFIDbModule.IsFrozenFile(fileName_Full)
+            frozen2 = DorroLio.EFIDbModule.IsFrozenFile(fileName_Full)
 
             ' Every per-window field used later is set explicitly below rather than taken from
             ' whatever the slot held before.
@@ -153,7 +153,7 @@ Namespace App.DeviceWorkspace
             pathdtb_full = CalneZa.EvneZa.GetLastVersionDb(pathdtb_full)
 
 
-            Dim x_Dtb As New RenveRix.EFITBaseNET
+            Dim x_Dtb As New DorroLio.EFITBaseNET
             Dim DtbWin As DataSet = New DataSet
             Dim TableName As String = ""
             Dim CDB_hasPasswordProtection As Boolean
@@ -164,7 +164,7 @@ Namespace App.DeviceWorkspace
             If System.IO.Path.GetExtension(pathdtb_full).ToUpper = ".CDB" Then
                 ' EFIDbOpen fills s_String, which is compared below. If the open fails, the window
                 ' is abandoned before any control is created.
-                If RenveRix.EFIDbModule.EFIDbOpen(x_Dtb, pathdtb_full, CDB_hasPasswordProtection, _
+                If DorroLio.EFIDbModule.EFIDbOpen(x_Dtb, pathdtb_full, CDB_hasPasswordProtection, _
                             s_String, False, False) = False Then
                     EditorStates(i_af).StatoDatiModificati = False
                     EditorStates(i_af).Loaded = False

@@ -4,7 +4,7 @@ Imports System.IO
 Imports System.Text
 Imports System.Xml
 Imports CalneZa
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports AppConfig
 Imports AppData
 Imports AppEnvironment
@@ -84,12 +84,12 @@ Partial Module CalibrationWindowLoader
         Dim dbg_NomeDb_2_Read_puro As String = ""
 
         Dim descr_key As String
-        Dim wGroup As RenveRix.CtrlWinClass
+        Dim wGroup As TalvaLor.CtrlWinClass
         Dim coloreTmp As System.Drawing.Color
         Dim gsize_extDB As Integer
-        Dim objDBa As RenveRix.EFITBaseNET
+        Dim objDBa As DorroLio.EFITBaseNET
         Dim wds As DataSet
-        Dim wcontrol As RenveRix.CtrlWinClass
+        Dim wcontrol As TalvaLor.CtrlWinClass
 
         Dim flagGaugeSizeIsDefined As Boolean
         Dim flagGaugeDividerIsDefined As Boolean
@@ -178,7 +178,7 @@ Partial Module CalibrationWindowLoader
 
             ' The load is abandoned, but an empty EFITBaseNET is still created: the exit code
             ' disposes objDBa for .WDB paths and would fail on Nothing.
-            objDBa = New RenveRix.EFITBaseNET
+            objDBa = New DorroLio.EFITBaseNET
             GoTo ARRIVED_HERE
 
         End If
@@ -225,9 +225,9 @@ Partial Module CalibrationWindowLoader
 
         ' Only .WDB is opened as a local database. Any other extension is read as device XML.
         If Path.GetExtension(dbPath).ToUpper = ".WDB" Then ' APRI UNA NORMALE FINESTRA WINDOWS =============================
-            objDBa = New RenveRix.EFITBaseNET
+            objDBa = New DorroLio.EFITBaseNET
 
-            If Not RenveRix.EFIDbModule.EFIDbOpen(objDBa, dbPath, serflag, defpsw, False, False) Then
+            If Not DorroLio.EFIDbModule.EFIDbOpen(objDBa, dbPath, serflag, defpsw, False, False) Then
 
                 ApplicationState.WindowStates(winState).StatoDatiModificati = False
                 ApplicationState.WindowStates(winState).Loaded = False
@@ -763,7 +763,7 @@ Partial Module CalibrationWindowLoader
                                 ' stay equal.
                                 descr_key = BuildTimestampedId(winState, idevice)
 
-                                wGroup = New RenveRix.CtrlWinClass
+                                wGroup = New TalvaLor.CtrlWinClass
                                 wGroup.MyKeyInCollection = descr_key
                                 wGroup.windowindex = winState
 
@@ -899,7 +899,7 @@ Partial Module CalibrationWindowLoader
                                                         If ApplicationState.WindowStates(winState).setCurrentDtb(MainForm.LanguageCode, MainForm.DevicesFolder, dbg_NomeDb_2_Read_completo, MainForm.DeviceTable) Then
                                                             writingWinInitFlag = False
 
-                                                            RenveRix.DeviceProperties.GetMainDevicePropertiesByDeviceIndex(
+                                                            TalvaLor.DeviceProperties.GetMainDevicePropertiesByDeviceIndex(
                                                                 MainForm.DeviceTable,
                                                                 MainForm.CommChannels(0).ECTCommObj,
                                                                 CommModes.Offline,
@@ -929,7 +929,7 @@ Partial Module CalibrationWindowLoader
                                             ' half-built window remains.
                                             If Not System.IO.File.Exists(dbg_NomeDb_2_Read_completo) Then
 
-                                                For Each MyCtrlgrp As RenveRix.CtrlWinClass In ApplicationState.Controls
+                                                For Each MyCtrlgrp As TalvaLor.CtrlWinClass In ApplicationState.Controls
                                                     If MyCtrlgrp.windowindex = winState Then
                                                         CloseControl(MyCtrlgrp)
                                                     End If
@@ -954,7 +954,7 @@ Partial Module CalibrationWindowLoader
 
                                                 writingWinInitFlag = False
 
-                                                RenveRix.DeviceProperties.GetMainDevicePropertiesByDeviceIndex(
+                                                TalvaLor.DeviceProperties.GetMainDevicePropertiesByDeviceIndex(
                                                     MainForm.DeviceTable,
                                                     MainForm.CommChannels(0).ECTCommObj,
                                                     CommModes.Offline,
@@ -983,7 +983,7 @@ Partial Module CalibrationWindowLoader
 
                                                     dbg_DeviceName = wGroup.DbMisBasePuro_get
 
-                                                    RenveRix.DeviceProperties.GetMainDevicePropertiesByDeviceIndex(
+                                                    TalvaLor.DeviceProperties.GetMainDevicePropertiesByDeviceIndex(
                                                         MainForm.DeviceTable,
                                                         MainForm.CommChannels(0).ECTCommObj,
                                                         CommModes.Offline,
@@ -1658,7 +1658,7 @@ Partial Module CalibrationWindowLoader
                 idevice = indiceApoggio
                 descr_key = BuildTimestampedId(winState, idevice)
 
-                wGroup = New RenveRix.CtrlWinClass
+                wGroup = New TalvaLor.CtrlWinClass
                 wGroup.MyKeyInCollection = descr_key
                 wGroup.windowindex = winState
 
@@ -1686,7 +1686,7 @@ Partial Module CalibrationWindowLoader
                 idevice = indiceApoggio
                 descr_key = BuildTimestampedId(winState, idevice)
 
-                wGroup = New RenveRix.CtrlWinClass
+                wGroup = New TalvaLor.CtrlWinClass
                 wGroup.MyKeyInCollection = descr_key
                 wGroup.windowindex = winState
 
@@ -1731,7 +1731,7 @@ Partial Module CalibrationWindowLoader
                 idevice = indiceApoggio
                 descr_key = BuildTimestampedId(winState, idevice)
 
-                wGroup = New RenveRix.CtrlWinClass
+                wGroup = New TalvaLor.CtrlWinClass
                 wGroup.MyKeyInCollection = descr_key
                 wGroup.windowindex = winState
 
@@ -1768,7 +1768,7 @@ Partial Module CalibrationWindowLoader
                 idevice = indiceApoggio
                 descr_key = BuildTimestampedId(winState, idevice)
 
-                wGroup = New RenveRix.CtrlWinClass
+                wGroup = New TalvaLor.CtrlWinClass
                 wGroup.MyKeyInCollection = descr_key
                 wGroup.windowindex = winState
 
@@ -1820,7 +1820,7 @@ Partial Module CalibrationWindowLoader
                 idevice = indiceApoggio
                 descr_key = BuildTimestampedId(winState, idevice)
 
-                wGroup = New RenveRix.CtrlWinClass
+                wGroup = New TalvaLor.CtrlWinClass
                 wGroup.MyKeyInCollection = descr_key
                 wGroup.windowindex = winState
 
@@ -1858,7 +1858,7 @@ Partial Module CalibrationWindowLoader
                 idevice = indiceApoggio
                 descr_key = BuildTimestampedId(winState, idevice)
 
-                wGroup = New RenveRix.CtrlWinClass
+                wGroup = New TalvaLor.CtrlWinClass
                 wGroup.MyKeyInCollection = descr_key
                 wGroup.windowindex = winState
 
@@ -1892,7 +1892,7 @@ Partial Module CalibrationWindowLoader
                 idevice = indiceApoggio
                 descr_key = BuildTimestampedId(winState, idevice)
 
-                wGroup = New RenveRix.CtrlWinClass
+                wGroup = New TalvaLor.CtrlWinClass
                 wGroup.MyKeyInCollection = descr_key
                 wGroup.windowindex = winState
 

@@ -10,7 +10,7 @@ Imports DevComponents.DotNetBar.SuperGrid
 Imports DevComponents.DotNetBar.Controls
 Imports Nevron.Chart
 Imports CalneZa
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports DevComponents.Instrumentation
 
 Imports DevComponents.Editors
@@ -306,7 +306,7 @@ Partial Module CalibrationWindowLoader
     ''' default is returned. Defaults are: the panel's Sottomodalita_comunicazione, mode 1, tracks
     ''' 1, interval 8 and legend 5. The interval is finally snapped to a power of two.
     ''' </summary>
-    Public Sub LoadStripChartSettings(ByVal appCfg As RenveRix.EFITBaseNET, ByVal pannello As Short, ByRef state As Short, ByRef mode As Short, ByRef tracks As Boolean, ByRef Interval As Integer, ByRef legend As Integer)
+    Public Sub LoadStripChartSettings(ByVal appCfg As DorroLio.EFITBaseNET, ByVal pannello As Short, ByRef state As Short, ByRef mode As Short, ByRef tracks As Boolean, ByRef Interval As Integer, ByRef legend As Integer)
 
         If (Not appCfg.EFIDtbTableFieldExists("StripChartVisible", 0)) Then
             appCfg.EFIDtbTableAddField("StripChartVisible", DataFieldType_Return.Integer_32, 0)

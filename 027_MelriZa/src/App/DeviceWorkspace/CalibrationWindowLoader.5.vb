@@ -11,7 +11,7 @@ Partial Module CalibrationWindowLoader
     ''' </summary>
     Public Sub SortWindowControls(ByVal alreadyConnected As Short)
         Dim mykey As String, pathApp As String
-        Dim k As RenveRix.CtrlWinClass
+        Dim k As TalvaLor.CtrlWinClass
         Dim f As Integer
         Dim tmpCollection As New Collection
 
@@ -52,7 +52,7 @@ Partial Module CalibrationWindowLoader
                         If pathApp = Trim(UCase(k.DbMisCompleto_get)) Then
                             'UGUALI
                             nowLenguageIndex += 1
-                            Dim kTemp As New RenveRix.CtrlWinClass
+                            Dim kTemp As New TalvaLor.CtrlWinClass
                             kTemp = k.Clone()
 
 
@@ -83,7 +83,7 @@ Partial Module CalibrationWindowLoader
     End Sub
 
 
-    Public Sub eliminaUnCtrlDirettamente(ByVal oCtrl As RenveRix.CtrlWinClass)
+    Public Sub eliminaUnCtrlDirettamente(ByVal oCtrl As TalvaLor.CtrlWinClass)
         ' The close message goes only to controls with a non-blank object GUID. Removal by key
         ' happens either way.
         If New String(oCtrl.CalibrazionePassaggio.ECTObjectGUID).Trim() <> "" Then
@@ -245,7 +245,7 @@ Partial Module CalibrationWindowLoader
 
     Public Sub RefreshStatusBarItems(ByVal alreadyConnected As Integer)
 
-        Dim k As RenveRix.CtrlWinClass
+        Dim k As TalvaLor.CtrlWinClass
         Dim i As Integer
 
         ' The bar is emptied first, so its items are rebuilt on each call and do not pile up.
@@ -290,7 +290,7 @@ Partial Module CalibrationWindowLoader
     End Sub
 
     Public Sub SetCommunicationEnabled(ByVal alreadyConnected As Integer)
-        Dim k As RenveRix.CtrlWinClass
+        Dim k As TalvaLor.CtrlWinClass
 
         For Each k In AppData.ApplicationState.ControlList
             If k.windowindex = alreadyConnected Then
@@ -305,7 +305,7 @@ Partial Module CalibrationWindowLoader
         Next
     End Sub
 
-    Public Function AreSameControl(ByVal c As RenveRix.CtrlWinClass, ByVal c2 As RenveRix.CtrlWinClass) As Boolean
+    Public Function AreSameControl(ByVal c As TalvaLor.CtrlWinClass, ByVal c2 As TalvaLor.CtrlWinClass) As Boolean
         Dim found As Boolean = False
 
         ' ID and window index are not compared, so controls on different windows can match.
@@ -316,9 +316,9 @@ Partial Module CalibrationWindowLoader
         Return found
     End Function
 
-    Public Function FindControl(ByVal alreadyConnected As Integer, ByVal py_id As Integer, ByRef trovato As Boolean) As RenveRix.CtrlWinClass
+    Public Function FindControl(ByVal alreadyConnected As Integer, ByVal py_id As Integer, ByRef trovato As Boolean) As TalvaLor.CtrlWinClass
 
-        Dim k As RenveRix.CtrlWinClass
+        Dim k As TalvaLor.CtrlWinClass
 
         trovato = False
 
@@ -330,7 +330,7 @@ Partial Module CalibrationWindowLoader
 
         ' When nothing matches, a new empty control is returned, never Nothing. Callers must check
         ' trovato.
-        Return New RenveRix.CtrlWinClass
+        Return New TalvaLor.CtrlWinClass
     End Function
 
 
@@ -354,7 +354,7 @@ Partial Module CalibrationWindowLoader
     ''' </summary>
     Public Sub SelectDatabaseFile()
 
-        Dim k As RenveRix.CtrlWinClass
+        Dim k As TalvaLor.CtrlWinClass
         Dim pathAttuale As String, oldpand As String
         Dim n As Short, i As Integer
 

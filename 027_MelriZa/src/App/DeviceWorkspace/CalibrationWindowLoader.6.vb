@@ -1,5 +1,5 @@
 Imports System.IO
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports AppConfig
 Imports AppData
 Imports Messaging

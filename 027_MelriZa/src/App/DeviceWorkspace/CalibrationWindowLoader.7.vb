@@ -5,8 +5,8 @@ Imports CalneZa
 Imports CalneZa.BriraLix
 Imports CalneZa.EvneZa
 Imports CalneZa.StringModule
-Imports RenveRix
-Imports RenveRix.EFIDbModule
+Imports TalvaLor, DorroLio
+Imports DorroLio.EFIDbModule
 Imports MelriZa
 Imports AppData
 Imports AppConfig
@@ -27,7 +27,7 @@ Partial Module CalibrationWindowLoader
         ' and strip-chart modes) or CalibrationItems (calibration mode) is emptied and refilled
         ' with one row per updatable control of this window. res is only ever set to False here,
         ' when the Loggable flag changes, so the caller must set it beforehand.
-        Dim Dbt_CONF_BASE As RenveRix.EFITBaseNET
+        Dim Dbt_CONF_BASE As DorroLio.EFITBaseNET
 
         Dim Nome_file_ini As String = ""
 

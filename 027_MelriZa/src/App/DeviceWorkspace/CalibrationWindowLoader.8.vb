@@ -2,7 +2,7 @@ Imports DevComponents.DotNetBar
 Imports System.Text
 Imports System.IO
 Imports System.Xml.Serialization
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports RemotableInterfaceLib
 
 Namespace App.DeviceWorkspace

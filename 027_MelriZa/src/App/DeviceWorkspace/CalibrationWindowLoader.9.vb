@@ -4,7 +4,7 @@ Imports MelriZa
 Imports CalneZa
 Imports System.Xml
 Imports System.IO
-Imports RenveRix
+Imports TalvaLor, DorroLio
 Imports System.Math
 Imports AppData
 Imports AppConfig
