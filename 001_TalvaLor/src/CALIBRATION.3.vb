@@ -1,6 +1,6 @@
 Imports GallaNor.BRISATIXComunicationModule
-Imports GallaNor
-Imports GallaNor.BRISATIXCalibrationMethods
+Imports CalneZa
+Imports CalneZa.ECTCalibrationMethods
 Imports GallaNor.BRISATIXCalibrationConfiguration
 
 Partial Public Class Calibration
@@ -72,8 +72,8 @@ Partial Public Class Calibration
         If BasicCalibrationInfo.CurrentDeviceIsEncrypted And db.Tables("CalibrationValues").Columns.Contains("Open") Then
             UseOpenFieldCrypted = True
         End If
-        Dim outputObjects() As OggettoDescrittoreClassFromDatabase
-        Dim outputObjectsNONumeric() As OggettoDescrittoreClassFromDatabase
+        Dim outputObjects() As OggettoDescrittoreClass
+        Dim outputObjectsNONumeric() As OggettoDescrittoreClass
         ' An upper bound of -1 means empty, so both arrays stay empty if RicavaOggettiSenzaBuchi
         ' adds nothing.
         ReDim outputObjects(-1)
@@ -105,7 +105,7 @@ Partial Public Class Calibration
         ' Starting at 1 keeps OGGETTI_ARRAY 1-based like every loop below; slot 0 of outputObjects
         ' is not copied.
         For cont = 1 To UBound(outputObjects)
-            OGGETTI_ARRAY(cont) = New OggettoDescrittoreClassFromDatabase
+            OGGETTI_ARRAY(cont) = New OggettoDescrittoreClass
             OGGETTI_ARRAY(cont) = outputObjects(cont).Clone
         Next
 
@@ -984,10 +984,10 @@ Partial Public Class Calibration
                 ' Nothing slots until the first existing object.
                 For k_index = UBound(OGGETTI_ARRAY) To 0 Step -1
                     If OGGETTI_ARRAY(k_index) IsNot Nothing Then Exit For
-                    OGGETTI_ARRAY(k_index) = New OggettoDescrittoreClassFromDatabase
+                    OGGETTI_ARRAY(k_index) = New OggettoDescrittoreClass
                 Next
             Else
-                OGGETTI_ARRAY(num_oggetti) = New OggettoDescrittoreClassFromDatabase
+                OGGETTI_ARRAY(num_oggetti) = New OggettoDescrittoreClass
             End If
             i_index = num_oggetti
             OGGETTI_ARRAY(i_index).tipo = 51

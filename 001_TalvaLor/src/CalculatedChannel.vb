@@ -1,5 +1,5 @@
 Imports DorroLio.EvmeLor
-Imports GallaNor
+Imports CalneZa
 Imports RemoteDeviceManagementInterface
 Imports System.Windows.Forms
 Imports TalvaLor.DeviceProperties

@@ -2,8 +2,8 @@ Imports System.Windows.Forms
 Imports System.Data.OleDb
 
 
-Imports GallaNor
-Imports GallaNor.CommonModuleAC
+Imports CalneZa
+Imports CalneZa.CommonModuleAC
 
 Partial Public Class Calibration
 
@@ -90,7 +90,7 @@ Partial Public Class Calibration
     ''' Returns only the first Y index, where the values begin, for the tipo codes listed. Every
     ''' other tipo returns 0. The T, X and Z bounds are computed and then discarded.
     ''' </summary>
-    Public Function OffsetValori(ByVal oggetto As OggettoDescrittoreClassFromDatabase) As Integer
+    Public Function OffsetValori(ByVal oggetto As OggettoDescrittoreClass) As Integer
         Dim T0 As Integer
         Dim T1 As Integer
         Dim X0 As Integer
@@ -117,7 +117,7 @@ Partial Public Class Calibration
     ''' Bp1Count = 4 and Bp2Count = 3 gives X 0..3, Z 4..6 and Y 7..18, because Y holds 4 * 3 = 12
     ''' cells.
     ''' </summary>
-    Public Sub AreeDiMemoriaPerXYZ(ByVal oggetto As OggettoDescrittoreClassFromDatabase, ByRef T0 As Integer, ByRef T1 As Integer, ByRef X0 As Integer, ByRef X1 As Integer, ByRef Y0 As Integer, ByRef Y1 As Integer, ByRef Z0 As Integer, ByRef Z1 As Integer)
+    Public Sub AreeDiMemoriaPerXYZ(ByVal oggetto As OggettoDescrittoreClass, ByRef T0 As Integer, ByRef T1 As Integer, ByRef X0 As Integer, ByRef X1 As Integer, ByRef Y0 As Integer, ByRef Y1 As Integer, ByRef Z0 As Integer, ByRef Z1 As Integer)
         ' aggiornato 31 10 2013
         Dim offsett As Integer
 
@@ -393,7 +393,7 @@ Partial Public Class Calibration
     ''' spaces. Longer text is cut, because the loop reads only the first QByte characters. A
     ''' character whose Asc code falls outside 0..255 makes Convert.ToByte throw OverflowException.
     ''' </summary>
-    Public Sub DaNomeVariabileEValoreStringaAssegnaByteInBufferBinario(ByVal finestra As Integer, ByVal oggetto As OggettoDescrittoreClassFromDatabase, ByVal nomevariabile As String, ByVal stringa As String, ByRef buffone() As Byte)
+    Public Sub DaNomeVariabileEValoreStringaAssegnaByteInBufferBinario(ByVal finestra As Integer, ByVal oggetto As OggettoDescrittoreClass, ByVal nomevariabile As String, ByVal stringa As String, ByRef buffone() As Byte)
         Dim indice As Integer
         Dim defaultvalue As String
 
@@ -411,7 +411,7 @@ Partial Public Class Calibration
     ''' offset variable fill consecutive cells. A non-float size other than 1, 2 or 4, or a float
     ''' whose size is not 4, writes nothing and leaves offset unchanged.
     ''' </summary>
-    Public Sub DaNomeVariabileEValoreNumericaAssegnaByteInBufferBinarioDellaTabella(ByVal finestra As Integer, ByVal oggetto As OggettoDescrittoreClassFromDatabase, ByVal rigadescrittore As Integer, ByRef offset As Integer, ByVal nomevariabile As String, ByVal valoreing As String, ByRef buffone() As Byte)
+    Public Sub DaNomeVariabileEValoreNumericaAssegnaByteInBufferBinarioDellaTabella(ByVal finestra As Integer, ByVal oggetto As OggettoDescrittoreClass, ByVal rigadescrittore As Integer, ByRef offset As Integer, ByVal nomevariabile As String, ByVal valoreing As String, ByRef buffone() As Byte)
         Dim indice As Integer
         Dim defaultvalue As Double
         Dim arraybytes() As Byte

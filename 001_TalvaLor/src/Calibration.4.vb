@@ -8,17 +8,18 @@ Imports System.Math
 Imports System.IO
 Imports System.IO.File
 Imports System.IO.Directory
-Imports GallaNor.EvneZa
+Imports CalneZa.EvneZa
 Imports GallaNor.FileAccessModule
-Imports GallaNor.MathModule
-Imports GallaNor.StringModule
+Imports CalneZa.MathModule
+Imports CalneZa.StringModule
 Imports GallaNor.StructProvider
-Imports GallaNor.Costanti
+Imports CalneZa.Costanti
 Imports GallaNor.Strutture
-Imports GallaNor.CommonModuleAC
+Imports CalneZa.CommonModuleAC
 Imports MILALIN.ModuloCRC16
 Imports MILALIN.CRCModule
 Imports GallaNor
+Imports CalneZa
 
 #End Region
 
@@ -155,7 +156,7 @@ Partial Public Class Calibration
         Return True
     End Function
 
-    Public Function Leggi_2_valori_per_limite(on_line_mode As Boolean, ByRef oggetto As OggettoDescrittoreClassFromDatabase, ByRef valore1() As Byte, ByRef valore2() As Byte, DeviceName As String, iniziotabella As ULong, OFFSETESTERNO As Long, assegnazione_a_vettore_tabella As Boolean, ByRef Generica_Tabella_array_0based() As Byte) As Boolean
+    Public Function Leggi_2_valori_per_limite(on_line_mode As Boolean, ByRef oggetto As OggettoDescrittoreClass, ByRef valore1() As Byte, ByRef valore2() As Byte, DeviceName As String, iniziotabella As ULong, OFFSETESTERNO As Long, assegnazione_a_vettore_tabella As Boolean, ByRef Generica_Tabella_array_0based() As Byte) As Boolean
         Dim ok As Boolean = False
         Dim ii As Integer
         Dim ind1 As Integer
@@ -224,8 +225,8 @@ Partial Public Class Calibration
 
     Public Function Calcola_conv_da_padre(finestra As Integer, indice_oggetto As Integer, indriga As Integer, ListaVariabiliFormule As Dictionary(Of String, CalibrationValueStructureAndContent), Optional ByRef ScalaturaModificata As Boolean = Nothing) As Boolean
         ScalaturaModificata = False
-        Dim lValoriCalcolatiModificatiConFormule As OggettoDescrittoreClassFromDatabase
-        Dim riga_clone As RigaClassFromDatabase
+        Dim lValoriCalcolatiModificatiConFormule As OggettoDescrittoreClass
+        Dim riga_clone As RigaClass
         Dim oggetto_padre As Integer
         Dim ridefinizione_del_limite_max_min_scala As Double
         Dim ridefinizione_del_limite_In_una_scala As Double
@@ -342,7 +343,7 @@ Partial Public Class Calibration
         End If
     End Function
 
-    Public Function Leggi_1_valore_per_oggetto(on_line_mode As Boolean, finestra As Integer, ByRef oggetto As OggettoDescrittoreClassFromDatabase, ByRef valore1() As Byte, _
+    Public Function Leggi_1_valore_per_oggetto(on_line_mode As Boolean, finestra As Integer, ByRef oggetto As OggettoDescrittoreClass, ByRef valore1() As Byte, _
                DeviceName As String, iniziotabella As ULong, assegnazione_a_vettore_tabella As Boolean) As Boolean
         Dim ok As Boolean = False
         Dim valore2 As Byte()
@@ -445,7 +446,7 @@ Partial Public Class Calibration
         Return False
     End Function
 
-    Public Function Leggi_n_bytes_per_oggetto(on_line_mode As Boolean, ByRef oggetto As OggettoDescrittoreClassFromDatabase, ByRef VALORE() As Short, DeviceName As String, iniziotabella As ULong, Nbytes As Integer, _
+    Public Function Leggi_n_bytes_per_oggetto(on_line_mode As Boolean, ByRef oggetto As OggettoDescrittoreClass, ByRef VALORE() As Short, DeviceName As String, iniziotabella As ULong, Nbytes As Integer, _
                                        assegnazione_a_vettore_tabella As Boolean, ByRef Generica_Tabella_array_0based() As Byte) As Boolean 'costruita per le CRC ma usabile per tutto con verifica di routine chiamanente
         Dim ok As Boolean = False
         Dim ii, risultato As Integer
@@ -481,7 +482,7 @@ Partial Public Class Calibration
         ' object.
         For indice_oggetto As Integer = UBound(OGGETTI_ARRAY) To 0 Step -1
             If Not (OGGETTI_ARRAY(indice_oggetto) Is Nothing) Then Exit For
-            OGGETTI_ARRAY(indice_oggetto) = New OggettoDescrittoreClassFromDatabase
+            OGGETTI_ARRAY(indice_oggetto) = New OggettoDescrittoreClass
         Next
     End Sub
 
@@ -505,7 +506,7 @@ Partial Public Class Calibration
                     Return ""
                 End If
             Catch ex As Exception
-                GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                 Return ""
             End Try
         End If
@@ -527,7 +528,7 @@ Partial Public Class Calibration
             ' "13".
             risultato = New DateTime(1, mese, 1).ToString("MMM")
         Catch ex As Exception
-            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
             risultato = mese.ToString().PadLeft(2, "0"c).Trim()
         End Try
         Return risultato

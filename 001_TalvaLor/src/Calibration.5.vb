@@ -1,7 +1,7 @@
 Option Explicit On
 Option Strict On
 
-Imports GallaNor
+Imports CalneZa
 Imports System.IO
 
 Partial Public Class Calibration
@@ -70,15 +70,15 @@ Partial Public Class Calibration
     ''' Returns an empty string when the dialog is closed without a selection.
     ''' </summary>
     Private Function PickDescriptor(ByVal b As System.Windows.Forms.Form, ByVal DescriptorsList As List(Of String)) As String
-        Dim frmLst As New GallaNor.FrmListaStringhePlain
-        GallaNor.EvneZa.Carico_lingua_form(TextDataSet, _languageCode, frmLst, "frmListaStringhePlain", False)
+        Dim frmLst As New CalneZa.FrmListaStringhePlain
+        CalneZa.EvneZa.Carico_lingua_form(TextDataSet, _languageCode, frmLst, "frmListaStringhePlain", False)
         frmLst.SearchVisible = False
         frmLst.My_MultiSelectFlag = False
         frmLst.My_RecordsCount = 0
         frmLst.My_Record = Nothing
         frmLst.My_List = New DataTable
         frmLst.My_Rowfilter = ""
-        frmLst.My_List.Columns.Add(GallaNor.CommonModuleAC.AggiungiCampo("Descriptor", 10, Nothing))
+        frmLst.My_List.Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("Descriptor", 10, Nothing))
         frmLst.Text = VoceDiDatabaseMenu("frmDescriptorType", "WINNAME")
         Dim i As Integer
         For i = 0 To DescriptorsList.Count - 1
@@ -108,7 +108,7 @@ Partial Public Class Calibration
 
 
     Public Function VoceDiDatabaseMenu(ByVal TABELLA As String, ByVal VOCE As String, Optional ByVal arg As String() = Nothing) As String
-        Return GallaNor.EvneZa.GetMenuItem(TextDataSet, TABELLA, _languageCode, VOCE, "", arg, False)
+        Return CalneZa.EvneZa.GetMenuItem(TextDataSet, TABELLA, _languageCode, VOCE, "", arg, False)
     End Function
 
 
@@ -217,9 +217,9 @@ Partial Public Class Calibration
             ' text.
             Case Else
                 'Convert frm format into binary
-                If GallaNor.BRISATIXCalibrationMethods.CalibrationASCIIFormatOrXML(NomeCompletoFileCalibrazione) Then
+                If CalneZa.ECTCalibrationMethods.CalibrationASCIIFormatOrXML(NomeCompletoFileCalibrazione) Then
                     'OK, it is a readable file
-                    If GallaNor.BRISATIXCalibrationMethods.ConvertiTabellaInBinarioBase0(NomeCompletoFileCalibrazione, NomeFileBinarioCheContieneIDati) Then
+                    If CalneZa.ECTCalibrationMethods.ConvertiTabellaInBinarioBase0(NomeCompletoFileCalibrazione, NomeFileBinarioCheContieneIDati) Then
                         'OK, file converted
 
                     Else
@@ -293,7 +293,7 @@ Partial Public Class Calibration
                     ' computed checksum.
                     Dim TotLun2 As Integer = UBound(byteCheckSumTemp)
                     Dim byteCheckSumNelFiletemp(TotLun2) As Byte
-                    Call GallaNor.BRISATIXCalibrationMethods.LeggiCheckSumBufferTabella(BufferContenenteLaTabella, byteCheckSumNelFiletemp, OggettoCalCheckSum.lunghezza_in_bytes.QByte, OggettoCalCheckSum.byte_inizio.QByte)
+                    Call CalneZa.ECTCalibrationMethods.LeggiCheckSumBufferTabella(BufferContenenteLaTabella, byteCheckSumNelFiletemp, OggettoCalCheckSum.lunghezza_in_bytes.QByte, OggettoCalCheckSum.byte_inizio.QByte)
                     ' The stored checksum is reversed by the same rule, so it is read back in the
                     ' same byte order the new value is written in.
                     If Not _communication.DevIDVAR(deviceName).LSBMSB Then
@@ -306,7 +306,7 @@ Partial Public Class Calibration
                     End If
 
 
-                    Call GallaNor.BRISATIXCalibrationMethods.AggiornaCheckSumBufferTabella(BufferContenenteLaTabella, byteCheckSumTemp, OggettoCalCheckSum.lunghezza_in_bytes.QByte, OggettoCalCheckSum.byte_inizio.QByte)
+                    Call CalneZa.ECTCalibrationMethods.AggiornaCheckSumBufferTabella(BufferContenenteLaTabella, byteCheckSumTemp, OggettoCalCheckSum.lunghezza_in_bytes.QByte, OggettoCalCheckSum.byte_inizio.QByte)
                     ' Once a checksum descriptor exists and its calculation succeeds, the file is
                     ' always rewritten, even if the value did not change.
                     modificato = True
@@ -427,7 +427,7 @@ Partial Public Class Calibration
         If GetTabellaDiCategoriaData(silentmode, parentform, on_Line_mode, NomeCompletoFileDeviceTarget, Categoria, TabellaTargetBase0 + 1, TabellaSelezionataBase1, 0, Primo, Ultimo, riempimento, Escaped) Then
             ' CUInt throws OverflowException for addresses above &HFFFFFFFF. A non-zero return
             ' means the conversion failed.
-            If GallaNor.BRISATIXCalibrationMethods.ConvertiDaSrecord(NomeCompletoFileCalibrazione, BufferVuoto, intestazione, CUInt(Primo), CUInt(Ultimo)) <> 0 Then
+            If CalneZa.ECTCalibrationMethods.ConvertiDaSrecord(NomeCompletoFileCalibrazione, BufferVuoto, intestazione, CUInt(Primo), CUInt(Ultimo)) <> 0 Then
                 If Not silentmode Then
                     Filtered_Gestione_MsgBox(silentmode, parentform, TextDataSet, DictionaryDataSet, _languageCode, MsgBoxStyle.Critical, 225, intestazione)
                 End If
@@ -582,19 +582,19 @@ Partial Public Class Calibration
                                     ret = True
                                 Else
 
-                                    Dim frmLst As New GallaNor.FrmListaStringhePlain
-                                    GallaNor.EvneZa.Carico_lingua_form(TextDataSet, _languageCode, frmLst, "frmListaStringhePlain", False)
+                                    Dim frmLst As New CalneZa.FrmListaStringhePlain
+                                    CalneZa.EvneZa.Carico_lingua_form(TextDataSet, _languageCode, frmLst, "frmListaStringhePlain", False)
                                     frmLst.SearchVisible = False
                                     frmLst.My_MultiSelectFlag = False
                                     frmLst.My_RecordsCount = 0
                                     frmLst.My_Record = Nothing
                                     frmLst.My_List = New DataTable
                                     frmLst.My_Rowfilter = ""
-                                    frmLst.My_List.Columns.Add(GallaNor.CommonModuleAC.AggiungiCampo("ID", 3, Nothing))
-                                    frmLst.My_List.Columns.Add(GallaNor.CommonModuleAC.AggiungiCampo("Start", 10, Nothing))
-                                    frmLst.My_List.Columns.Add(GallaNor.CommonModuleAC.AggiungiCampo("End", 10, Nothing))
-                                    frmLst.My_List.Columns.Add(GallaNor.CommonModuleAC.AggiungiCampo("Source", 10, Nothing))
-                                    frmLst.My_List.Columns.Add(GallaNor.CommonModuleAC.AggiungiCampo("FillByte", 10, Nothing))
+                                    frmLst.My_List.Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("ID", 3, Nothing))
+                                    frmLst.My_List.Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("Start", 10, Nothing))
+                                    frmLst.My_List.Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("End", 10, Nothing))
+                                    frmLst.My_List.Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("Source", 10, Nothing))
+                                    frmLst.My_List.Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("FillByte", 10, Nothing))
                                     frmLst.Text = VoceDiDatabaseMenu("frmListaIndirizziAreaSrecord", "SRECORDLIST_TITLE")
                                     Dim i As Integer
                                     For i = 0 To items.Count - 1

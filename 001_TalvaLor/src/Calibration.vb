@@ -1,6 +1,7 @@
 Imports RemoteDeviceManagementInterface
 Imports DorroLio
 Imports GallaNor
+Imports CalneZa
 
 Partial Public Class Calibration
 
@@ -22,8 +23,8 @@ Partial Public Class Calibration
     Public extern_animation_requested As Boolean
     Public IndiceOggettoLim() As Integer
     Public limiticalcolati() As Double
-    Public OGGETTI_ARRAY() As OggettoDescrittoreClassFromDatabase
-    Public GRUPPI_ARRAY() As GallaNor.EvneZa.GRUPPO_TIPO
+    Public OGGETTI_ARRAY() As OggettoDescrittoreClass
+    Public GRUPPI_ARRAY() As CalneZa.EvneZa.GRUPPO_TIPO
     Public Tabella_array_0based() As Byte
     Public historys() As calibrationHistoryClass
     Public FactoryNameDictionary As Dictionary(Of String, Integer)
@@ -32,7 +33,7 @@ Partial Public Class Calibration
     ''' An upper bound of -1 declares an empty array, not Nothing, so loops over it run zero
     ''' times.
     ''' </summary>
-    Public StepChangedBufferInfo(-1) As GallaNor.EvneZa.ModifiedByteInfo
+    Public StepChangedBufferInfo(-1) As CalneZa.EvneZa.ModifiedByteInfo
     Public numero_variabili_in_albero As Integer
     Public GruppiVisibili As Boolean
     Public OggettiDelGruppoVisibili As Boolean
@@ -41,7 +42,7 @@ Partial Public Class Calibration
     Public Visualizzazione2d As Boolean
     Public Visualizzazione3d As Boolean
     Public BasicCalibrationInfo As CalibrationInfoType
-    Public oggetto_NomeEData As New OggettoDescrittoreClassFromDatabase
+    Public oggetto_NomeEData As New OggettoDescrittoreClass
     Public HaOggettoNomeEdata As Boolean
     Public Notes As String
     Public ListaNomiTabelle As List(Of String)
@@ -174,7 +175,7 @@ Partial Public Class Calibration
     Public ReferenceCalibrationIndex As Integer
 
 
-    Public SessionDataLocalCopy As GallaNor.EvneZa.PassaggioDatiEditazioneCalibrazione
+    Public SessionDataLocalCopy As CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione
 
     Private _debugEnabled As Boolean
     Private _serverNodes As List(Of ECTServerNode)
@@ -304,8 +305,8 @@ Partial Public Class Calibration
 
 
         ' Both data sets are owned by this instance and are disposed in Close.
-        Call GallaNor.EvneZa.CaricaFileMenu("DALMETRA", TextDataSet)
-        Call GallaNor.EvneZa.CaricaFileMenu("MelsaVik", DictionaryDataSet)
+        Call CalneZa.EvneZa.CaricaFileMenu("DALMETRA", TextDataSet)
+        Call CalneZa.EvneZa.CaricaFileMenu("MelsaVik", DictionaryDataSet)
 
         Call Initialize()
     End Sub
@@ -362,7 +363,7 @@ Partial Public Class Calibration
         FactoryNameDictionary = New Dictionary(Of String, Integer)
         DisplayIdentifierDictionary = New Dictionary(Of String, Integer)
 
-        Me.oggetto_NomeEData = New OggettoDescrittoreClassFromDatabase
+        Me.oggetto_NomeEData = New OggettoDescrittoreClass
     End Sub
 
 #End Region

@@ -1,5 +1,6 @@
 Imports System.Xml
 Imports GallaNor
+Imports CalneZa
 
 
 Partial Public Class Calibration
@@ -87,7 +88,7 @@ prova:
                         ' Otherwise i stays 0 and the first child is used.
                         If Level1Child.ChildNodes.Count > 1 Then
                             Dim frm_1 As New FrmListaStringhePlain
-                            EvneZa.Carico_lingua_form(TextDataSet, _languageCode, frm_1, "frmListaStringhePlain", False)
+                            CalneZa.EvneZa.Carico_lingua_form(TextDataSet, _languageCode, frm_1, "frmListaStringhePlain", False)
                             frm_1.SearchVisible = False
                             frm_1.My_MultiSelectFlag = False
                             frm_1.My_RecordsCount = 0
@@ -100,7 +101,7 @@ prova:
                             frm_1.My_List.Columns(1).Caption = "System"
 
                             'System options
-                            frm_1.Text = EvneZa.GetMenuItem(TextDataSet, "frmWinEditor", _languageCode, "CDFXSYSTEMOPTIONS", "", Nothing, False)
+                            frm_1.Text = CalneZa.EvneZa.GetMenuItem(TextDataSet, "frmWinEditor", _languageCode, "CDFXSYSTEMOPTIONS", "", Nothing, False)
 
                             For indice = 0 To Level1Child.ChildNodes.Count - 1
                                 For Each Level2Child As XmlNode In Level1Child.ChildNodes.Item(indice).ChildNodes
@@ -299,7 +300,7 @@ prova:
                                                                             Dim item2 As String = L7.Name
                                                                             Select Case item2
                                                                                 Case "SW-AXIS-CONT"
-                                                                                    Dim onemode As OggettoDescrittoreClassFromDatabase = Me.OGGETTI_ARRAY(valueindex_in_our_databse)
+                                                                                    Dim onemode As OggettoDescrittoreClass = Me.OGGETTI_ARRAY(valueindex_in_our_databse)
                                                                                     ' The first SW-AXIS-CONT of an instance is written
                                                                                     ' with 3 and every later one with 4. So with three
                                                                                     ' axes the values are 3, 4, 4.
@@ -393,11 +394,11 @@ prova:
                 qualedefault = ""
                 Select Case CDFXKeyFiled
                     Case KeyFieldEnum.FactoryName
-                        qualedefault = EvneZa.GetMenuItem(DictionaryDataSet, "Dictionary", _languageCode, "FactoryName", "", Nothing, False)
+                        qualedefault = CalneZa.EvneZa.GetMenuItem(DictionaryDataSet, "Dictionary", _languageCode, "FactoryName", "", Nothing, False)
                     Case KeyFieldEnum.DisplayName
-                        qualedefault = EvneZa.GetMenuItem(DictionaryDataSet, "Dictionary", _languageCode, "DisplayName", "", Nothing, False)
+                        qualedefault = CalneZa.EvneZa.GetMenuItem(DictionaryDataSet, "Dictionary", _languageCode, "DisplayName", "", Nothing, False)
                     Case KeyFieldEnum.ASAPName
-                        qualedefault = EvneZa.GetMenuItem(DictionaryDataSet, "Dictionary", _languageCode, "ASAPName", "", Nothing, False)
+                        qualedefault = CalneZa.EvneZa.GetMenuItem(DictionaryDataSet, "Dictionary", _languageCode, "ASAPName", "", Nothing, False)
                 End Select
 
                 ' This question is always shown, even in silent mode, because False is passed

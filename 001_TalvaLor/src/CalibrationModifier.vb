@@ -1,12 +1,12 @@
 Imports System.Drawing
 Imports System.Windows.Forms
 Imports System.Runtime.InteropServices
-Imports GallaNor
-Imports GallaNor.EvneZa
-Imports GallaNor.StringModule
-Imports GallaNor.MathModule
-Imports GallaNor.FontModule
-Imports GallaNor.FormAndControlModule
+Imports CalneZa
+Imports CalneZa.EvneZa
+Imports CalneZa.StringModule
+Imports CalneZa.MathModule
+Imports CalneZa.FontModule
+Imports CalneZa.FormAndControlModule
 Imports RemoteDeviceManagementInterface
 
 ''' <summary>
@@ -231,7 +231,7 @@ Public Class CalibrationModifier
     ''' All results are clamped to the type's range narrowed by MinEdit..MaxEdit, and rounded to a
     ''' storable raw code.
     ''' </summary>
-    Public Function Grid_key_filter(ByVal ownerform As System.Windows.Forms.Form, ByVal BpInfaseDiEditazione As Boolean, ByVal comandoDiretto As Integer, ByVal BP2_corrente As Integer, ByVal BP1_corrente As Integer, ByVal scaling As GallaNor.ScaleConverter, ByVal MinEdit As Double, ByVal MaxEdit As Double, ByVal VarName As String, ByVal Formato As String, ByVal Unit As String, ByVal Selezionati As List(Of GallaNor.EvneZa.GridBPsIndexes), ByVal Valore_RC1 As Double, ByVal Valore_RC2 As Double, ByVal VarName_BP1RC1 As String, ByVal VarName_BP1RC2 As String, ByVal Formato_BP1 As String, ByVal Valore_BP1RC() As Double, ByVal VarName_BP2RC1 As String, ByVal VarName_BP2RC2 As String, ByVal Formato_BP2 As String, ByVal Valore_BP2RC() As Double, ByVal correzione_assoluta_valore As System.Windows.Forms.ToolStripTextBox, ByVal correzione_percentuale_valore As System.Windows.Forms.ToolStripTextBox, ByVal Valore_input_diretto As System.Windows.Forms.ToolStripTextBox) As Boolean
+    Public Function Grid_key_filter(ByVal ownerform As System.Windows.Forms.Form, ByVal BpInfaseDiEditazione As Boolean, ByVal comandoDiretto As Integer, ByVal BP2_corrente As Integer, ByVal BP1_corrente As Integer, ByVal scaling As GallaNor.ScaleConverter, ByVal MinEdit As Double, ByVal MaxEdit As Double, ByVal VarName As String, ByVal Formato As String, ByVal Unit As String, ByVal Selezionati As List(Of CalneZa.EvneZa.GridBPsIndexes), ByVal Valore_RC1 As Double, ByVal Valore_RC2 As Double, ByVal VarName_BP1RC1 As String, ByVal VarName_BP1RC2 As String, ByVal Formato_BP1 As String, ByVal Valore_BP1RC() As Double, ByVal VarName_BP2RC1 As String, ByVal VarName_BP2RC2 As String, ByVal Formato_BP2 As String, ByVal Valore_BP2RC() As Double, ByVal correzione_assoluta_valore As System.Windows.Forms.ToolStripTextBox, ByVal correzione_percentuale_valore As System.Windows.Forms.ToolStripTextBox, ByVal Valore_input_diretto As System.Windows.Forms.ToolStripTextBox) As Boolean
 
         Dim VALORE_CORRENTE As Double, VALORE_BASE As Double, correzione As Double, correzione_percentuale As Double
         Dim correzione_percentuale_applicata As Double
@@ -1081,7 +1081,7 @@ verificaE_eventualeScrittura:
     ''' the list as it was. Example: column cells with Bp2 5, 3, 4 become 3, 4, 5, while 3, 5, 6
     ''' fails at 4. Duplicates also fail, because some index after them is never found.
     ''' </summary>
-    Public Sub RiordinaSelezione(ByRef Selezionati As List(Of GallaNor.EvneZa.GridBPsIndexes), ByRef SelezioneContinua As Boolean)
+    Public Sub RiordinaSelezione(ByRef Selezionati As List(Of CalneZa.EvneZa.GridBPsIndexes), ByRef SelezioneContinua As Boolean)
 
         If Selezionati.Count <= 1 Then
             SelezioneContinua = False
@@ -1102,7 +1102,7 @@ verificaE_eventualeScrittura:
         End If
 
         ' Work on a copy, so the caller's list is replaced only when the whole run is found.
-        Dim SelezioneNuova As New List(Of GallaNor.EvneZa.GridBPsIndexes)
+        Dim SelezioneNuova As New List(Of CalneZa.EvneZa.GridBPsIndexes)
         SelezioneNuova.AddRange(Selezionati)
 
         If AsseVariabile Then
@@ -2371,7 +2371,7 @@ SelezioneIncoerente:
     Sub InputDatiInterpolazione( _
                         ByVal ownerform As System.Windows.Forms.Form, _
                         ByVal OggettoInModifica As OggettoDescrittoreClass, _
-                        ByVal Selezionati As List(Of GallaNor.EvneZa.GridBPsIndexes), _
+                        ByVal Selezionati As List(Of CalneZa.EvneZa.GridBPsIndexes), _
                         ByVal Formato As String, _
                         ByVal val_min As Double, _
                         ByVal val_max As Double, _
@@ -2437,7 +2437,7 @@ SelezioneIncoerente:
 
         ' Text lookup by table and key in the selected language.
         VoceDiDatabaseMenu = _
-         GallaNor.EvneZa.GetMenuItem(Me.ApplicationMenu, TABELLA, Me.LinguaSelStringID, VOCE, "", arg, False)
+         CalneZa.EvneZa.GetMenuItem(Me.ApplicationMenu, TABELLA, Me.LinguaSelStringID, VOCE, "", arg, False)
 
     End Function
 
@@ -3598,14 +3598,14 @@ finemessaggio:
         Me.passaggella.ChangedMemoryAreaSize = Size
 
         Try
-            Dim cippato As IntPtr = GallaNor.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_MAINMENU_MSG_MANAGER")
+            Dim cippato As IntPtr = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_MAINMENU_MSG_MANAGER")
             ' No such window means no notification and no error.
             If Not cippato.ToInt32 = 0 Then
                 Dim strToSend(Me.passaggella.StructureSize()) As Byte 'Prepare the values to be passed
                 Dim ByteArrayToSend() As Byte = Me.passaggella.ToByteArray()
                 Dim lpBuffer As IntPtr = Marshal.AllocCoTaskMem(Me.passaggella.StructureSize())
                 Marshal.Copy(ByteArrayToSend, 0, lpBuffer, Me.passaggella.StructureSize())
-                Dim CopyDataStruct As New GallaNor.MessageModule.COPYDATASTRUCT
+                Dim CopyDataStruct As New CalneZa.MessageModule.COPYDATASTRUCT
                 With CopyDataStruct
                     .cbData = Me.passaggella.StructureSize()
                     .dwData = IntPtr.Zero
@@ -3613,7 +3613,7 @@ finemessaggio:
                 End With
                 ' Any failure in the send is swallowed, so a missing or failing receiver never
                 ' stops the edit.
-                Call GallaNor.MessageModule.SuperSendMessageCopy(cippato, GallaNor.MessageModule.WM_COPYDATA, CustomBase + Me.AppID, CopyDataStruct)
+                Call CalneZa.MessageModule.SuperSendMessageCopy(cippato, CalneZa.MessageModule.WM_COPYDATA, CustomBase + Me.AppID, CopyDataStruct)
             End If
         Catch ex As Exception
             'nop
@@ -3787,7 +3787,7 @@ finemessaggio:
                     oflessa += 8
 
                 Else
-                    GallaNor.TimeModule.msPause(500)
+                    CalneZa.TimeModule.msPause(500)
                     ho = CType(ho + 1, Short)
                     If ho > 10 Then
                         ErroreInFaseDiLettura = True
@@ -3884,7 +3884,7 @@ RipristinoRichiestaPWFrommodifiche: 'routine per ripristinare la rich. pwd dopo 
         If risposta And Me.GetCommonPassword(DeviceName, IndiceTabella) <> "" Then
             UserEnteredLockString = Me.GetCommonPassword(DeviceName, IndiceTabella)
         Else
-            UserEnteredLockString = Me.CustomInputBox(Nothing, GallaNor.EvneZa.GetMenuItem(LocalCommonMenu, "InputBox", LinguaSel, "INP2", "", {Str(IndiceTabella)}, False), modulename, "", "", InputCancel, False, True)
+            UserEnteredLockString = Me.CustomInputBox(Nothing, CalneZa.EvneZa.GetMenuItem(LocalCommonMenu, "InputBox", LinguaSel, "INP2", "", {Str(IndiceTabella)}, False), modulename, "", "", InputCancel, False, True)
         End If
 
         If UserEnteredLockString = "" Or InputCancel Then

@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 Imports GallaNor.MemDeclaration
 Imports DorroLio.ELVENODbModule
 Imports System.IO.Path

@@ -6,12 +6,13 @@ Imports System.IO
 Imports System.Collections.Generic
 Imports System.Array
 Imports System.Enum
-Imports GallaNor.EvneZa
-Imports GallaNor.FileModule
-Imports GallaNor.RegistryUtilityModule
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.StringModule
+Imports CalneZa.EvneZa
+Imports CalneZa.FileModule
+Imports CalneZa.RegistryUtilityModule
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.StringModule
 Imports GallaNor
+Imports CalneZa
 Imports System.Text.RegularExpressions
 
 Public Class CtrlWinClass

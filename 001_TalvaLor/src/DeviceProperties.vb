@@ -1,5 +1,5 @@
 Imports DorroLio
-Imports GallaNor
+Imports CalneZa
 
 Public Module DeviceProperties
 
@@ -359,7 +359,7 @@ Public Module DeviceProperties
 
         ' A False result means the byte-order data had to be adjusted and must be saved; Microchip
         ' row 0 needs both MC_ columns.
-        If EvneZa.Verifica_LSBMSB(LocalDataSet) = False Then
+        If CalneZa.EvneZa.Verifica_LSBMSB(LocalDataSet) = False Then
             SalvaFlag = True
         End If
         DevMapCl.LSBMSB = LocalDataSet.Tables("Microchip").Rows(0)("MC_LSBMSB")

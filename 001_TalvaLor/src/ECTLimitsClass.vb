@@ -43,7 +43,7 @@ Public Class ECTLimitsClass : Implements IDisposable
     ''' flags into Base. Returns True, and sets Base.DeviceParametersOk, only when every address and
     ''' the table length were resolved; any failure jumps to EXT_REALTIME with both still False.
     ''' </summary>
-    Public Function GetCalibrationInfo_RAM(modulename As String, moduleCodedTitle As String, ByVal DeviceFileFullPathWithMultiDeviceIDIFRequired As String, ByVal db As DataSet, ByVal deviceIsEncrypted As Boolean, ByVal TipoCalibrazioneBase1 As Integer, ByVal IndiceCalibrazioneBase1 As Integer, ByRef Base As GallaNor.CalibrationInfoType) As Boolean
+    Public Function GetCalibrationInfo_RAM(modulename As String, moduleCodedTitle As String, ByVal DeviceFileFullPathWithMultiDeviceIDIFRequired As String, ByVal db As DataSet, ByVal deviceIsEncrypted As Boolean, ByVal TipoCalibrazioneBase1 As Integer, ByVal IndiceCalibrazioneBase1 As Integer, ByRef Base As CalneZa.CalibrationInfoType) As Boolean
         Dim ContenutoCampoPerApertura As String
         Dim ContenutoCampoDcp As String
         Dim scalatoreindiceinf As Integer
@@ -144,7 +144,7 @@ Public Class ECTLimitsClass : Implements IDisposable
         Check_PasswordOk_requested = False
         If Check_PasswordOk_requested Then
 
-            Base.IndirizzoAssolutoWwTab1 = ECTCommObj.IndirizzoSToAssolutoDaContenuto(True, device_name1, "", "", GallaNor.EvneZa.ContenutoCampoStpp(Base.ContenutoCampoMapDcp), scalatoreindiceinf)
+            Base.IndirizzoAssolutoWwTab1 = ECTCommObj.IndirizzoSToAssolutoDaContenuto(True, device_name1, "", "", CalneZa.EvneZa.ContenutoCampoStpp(Base.ContenutoCampoMapDcp), scalatoreindiceinf)
             If Not Base.IndirizzoAssolutoWwTab1.IsOK Then
                 GoTo EXT_REALTIME
             End If
@@ -165,7 +165,7 @@ Public Class ECTLimitsClass : Implements IDisposable
                            CommonMenu, LinguaSel, False, RevFileInutile, Password_Has_Been_Changed) Then
                 ECTCommObj.ApriMappa(device_name1, Base.ContenutoCampoPerAperturaMappa, IndiceCalibrazioneBase1, True)
                 If Password_Has_Been_Changed Then
-                    GallaNor.ProcessAndWindowModule.CalibrationPasswordHasChanged(Base.DescriptorCategory, IndiceCalibrazioneBase1, moduleCodedTitle)
+                    CalneZa.ProcessAndWindowModule.CalibrationPasswordHasChanged(Base.DescriptorCategory, IndiceCalibrazioneBase1, moduleCodedTitle)
                 End If
             End If
             '------------------------------------------------------------------------------------------
@@ -314,17 +314,17 @@ EXT_REALTIME:
         Dim ub As ULong
 
         Select Case Tipo
-            Case GallaNor.LIMIT.TNOM
+            Case CalneZa.LIMIT.TNOM
                 If Leggi_2_valori_per_limite(NByteSingleValue, OffsetLimite, datobyte, datobyte2, devicename, iniziotabella, 0) = False Then
                     Calcola_limite = False
                     Exit Function
                 End If
-                num1 = GallaNor.MathModule.CalcolavaloreDaArray(datobyte)
+                num1 = CalneZa.MathModule.CalcolavaloreDaArray(datobyte)
                 num2 = CDbl(datobyte2(1) * 256 + datobyte2(0))
-                res = GallaNor.MathModule.TnomUpdate(num1, num2, ZN1, ZN2)
+                res = CalneZa.MathModule.TnomUpdate(num1, num2, ZN1, ZN2)
 
 
-            Case GallaNor.LIMIT.MIN 'minimo
+            Case CalneZa.LIMIT.MIN 'minimo
                 If Leggi_2_valori_per_limite(NByteSingleValue, OffsetLimite, datobyte, datobyte2, devicename, iniziotabella, 0) = False Then
                     Calcola_limite = False
                     Exit Function
@@ -335,11 +335,11 @@ EXT_REALTIME:
 
                 num1 = num1int
                 num2 = num2int
-                res = GallaNor.MathModule.MinUpdate(num1, num2, ZN1, ZN2)
+                res = CalneZa.MathModule.MinUpdate(num1, num2, ZN1, ZN2)
 
 
 
-            Case GallaNor.LIMIT.MAX 'maximo
+            Case CalneZa.LIMIT.MAX 'maximo
                 If Leggi_2_valori_per_limite(NByteSingleValue, OffsetLimite, datobyte, datobyte2, devicename, iniziotabella, 0) = False Then
                     Calcola_limite = False
                     Exit Function
@@ -350,10 +350,10 @@ EXT_REALTIME:
 
                 num1 = num1int
                 num2 = num2int
-                res = GallaNor.MathModule.MaxUpdate(num1, num2, ZN1, ZN2)
+                res = CalneZa.MathModule.MaxUpdate(num1, num2, ZN1, ZN2)
 
 
-            Case GallaNor.LIMIT.SEGN 'valor segnale max e valore segnale minimo codificati con bit MSB--------------
+            Case CalneZa.LIMIT.SEGN 'valor segnale max e valore segnale minimo codificati con bit MSB--------------
                 If Leggi_2_valori_per_limite(NByteSingleValue, OffsetLimite, datobyte, datobyte2, devicename, iniziotabella, 0) = False Then
                     Calcola_limite = False
                     Exit Function
@@ -365,7 +365,7 @@ EXT_REALTIME:
                 res = num1
 
 
-            Case GallaNor.LIMIT.XASSOLUTO_ZERO
+            Case CalneZa.LIMIT.XASSOLUTO_ZERO
                 If Leggi_2_valori_per_limite(NByteSingleValue, OffsetLimite, datobyte, datobyte2, devicename, iniziotabella, 0) = False Then
                     Calcola_limite = False
                     Exit Function
@@ -377,7 +377,7 @@ EXT_REALTIME:
                 res = seg_addr
 
 
-            Case GallaNor.LIMIT.XD1, GallaNor.LIMIT.XD2, GallaNor.LIMIT.YD1, GallaNor.LIMIT.YD2, GallaNor.LIMIT.YD3, GallaNor.LIMIT.YD4, GallaNor.LIMIT.YD5
+            Case CalneZa.LIMIT.XD1, CalneZa.LIMIT.XD2, CalneZa.LIMIT.YD1, CalneZa.LIMIT.YD2, CalneZa.LIMIT.YD3, CalneZa.LIMIT.YD4, CalneZa.LIMIT.YD5
 
                 If Leggi_2_valori_per_limite(NByteSingleValue, OffsetLimite, datobyte, datobyte2, devicename, iniziotabella, 0) = False Then
                     Calcola_limite = False
@@ -397,7 +397,7 @@ EXT_REALTIME:
                         num2int = Math.Abs(num2int)
                     Case 2
                         ub = CULng((2 ^ 16) - 1) 'esempio, a seconda del numero.
-                        GallaNor.MathModule.CONV_COMP2_Limite_con_segno(num2int, ub)
+                        CalneZa.MathModule.CONV_COMP2_Limite_con_segno(num2int, ub)
                 End Select
 
                 num2 = num2int
@@ -410,11 +410,11 @@ EXT_REALTIME:
                 ' The scaled value is the raw value times the fixed factor, divided by
                 ' common_mult_zn1(ZN1) times ZN2. The result is then divided by 10 ^ XD2 for the
                 ' decimal places.
-                fondo_scala_ext = (((((&HE4E1C0)) * num2) / ((GallaNor.MathModule.common_mult_zn1(ZN1)) * den2)))
+                fondo_scala_ext = (((((&HE4E1C0)) * num2) / ((CalneZa.MathModule.common_mult_zn1(ZN1)) * den2)))
 
                 res = fondo_scala_ext / (10 ^ XD2)
 
-            Case GallaNor.LIMIT.XD1K, GallaNor.LIMIT.XD2K, GallaNor.LIMIT.YD1K, GallaNor.LIMIT.YD2K, GallaNor.LIMIT.YD3K, GallaNor.LIMIT.YD4K, GallaNor.LIMIT.YD5K 'fondo scala esteso
+            Case CalneZa.LIMIT.XD1K, CalneZa.LIMIT.XD2K, CalneZa.LIMIT.YD1K, CalneZa.LIMIT.YD2K, CalneZa.LIMIT.YD3K, CalneZa.LIMIT.YD4K, CalneZa.LIMIT.YD5K 'fondo scala esteso
                 'fondo_scala: xd1k, xd2k, yd1k, yd2k, yd3k, yd4k e yd5k
 
                 If Leggi_2_valori_per_limite(NByteSingleValue, OffsetLimite, datobyte, datobyte2, devicename, iniziotabella, 0) = False Then
@@ -432,7 +432,7 @@ EXT_REALTIME:
                     Case 2 'il bit MSB e rqpresentativo della codifica complemeto a 2 che puo variare in funzione del numero di bit utilizzato per la
                         'codifica
                         ub = CULng((2 ^ 16) - 1) 'esempio, a seconda del numero.
-                        GallaNor.MathModule.CONV_COMP2_Limite_con_segno(num2int, ub)
+                        CalneZa.MathModule.CONV_COMP2_Limite_con_segno(num2int, ub)
                 End Select
 
                 num2 = num2int
@@ -442,7 +442,7 @@ EXT_REALTIME:
                 fondo_scala_ext = num2
                 res = fondo_scala_ext / 10 ^ XD2
 
-            Case GallaNor.LIMIT.XL1, GallaNor.LIMIT.XL2, GallaNor.LIMIT.YL1, GallaNor.LIMIT.YL2, GallaNor.LIMIT.YL3, GallaNor.LIMIT.YL4, GallaNor.LIMIT.YL5
+            Case CalneZa.LIMIT.XL1, CalneZa.LIMIT.XL2, CalneZa.LIMIT.YL1, CalneZa.LIMIT.YL2, CalneZa.LIMIT.YL3, CalneZa.LIMIT.YL4, CalneZa.LIMIT.YL5
                 If Leggi_2_valori_per_limite(NByteSingleValue, OffsetLimite, datobyte, datobyte2, devicename, iniziotabella, 0) = False Then
                     Calcola_limite = False
                     Exit Function
@@ -458,7 +458,7 @@ EXT_REALTIME:
                     Case 2 'il bit MSB e rqpresentativo della codifica complemeto a 2 che puo variare in funzione del numero di bit utilizzato per la
                         'codifica
                         ub = CULng((2 ^ 16) - 1) 'esempio, a seconda del numero.
-                        GallaNor.MathModule.CONV_COMP2_Limite_con_segno(num2int, ub)
+                        CalneZa.MathModule.CONV_COMP2_Limite_con_segno(num2int, ub)
                 End Select
 
 
@@ -484,7 +484,7 @@ EXT_REALTIME:
     Public Function Leggi_limiti_on_line(modulename As String, modulecodedtitle As String, ownerform As Windows.Forms.Form, MyRemotableInterface As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface, AlterParameter As DorroLio.EvmeLor.AlterDeviceEnum, ByVal DeviceFileFullPathWithMultiDeviceIDIFRequired As String, ByVal descriptor_complete_name As String, ByVal calibrationtype_1based As Integer, ByRef LimitiCalcolati() As Double) As Boolean
 
 
-        Dim Base As New GallaNor.CalibrationInfoType
+        Dim Base As New CalneZa.CalibrationInfoType
         ' Indexes 0 to 30 are zeroed on every call. A limit that is never computed, including when
         ' the description or table cannot be read, stays 0.
         ReDim LimitiCalcolati(30)
@@ -573,10 +573,10 @@ EXT_REALTIME:
     ''' True only if the description, table and static address resolve and every variable is read.
     ''' It stops at the first failed read, keeping values already updated.
     ''' </summary>
-    Public Function Leggi_valori_formula_on_line(modulename As String, modulecodedtitle As String, ownerform As Windows.Forms.Form, MyRemotableInterface As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface, AlterParameter As DorroLio.EvmeLor.AlterDeviceEnum, ByVal DeviceFileFullPathWithMultiDeviceIDIFRequired As String, ByVal calibrationtype_1based As Integer, ByRef ListaVariabiliFormule As Dictionary(Of String, GallaNor.CalibrationValueStructureAndContent)) As Boolean
+    Public Function Leggi_valori_formula_on_line(modulename As String, modulecodedtitle As String, ownerform As Windows.Forms.Form, MyRemotableInterface As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface, AlterParameter As DorroLio.EvmeLor.AlterDeviceEnum, ByVal DeviceFileFullPathWithMultiDeviceIDIFRequired As String, ByVal calibrationtype_1based As Integer, ByRef ListaVariabiliFormule As Dictionary(Of String, CalneZa.CalibrationValueStructureAndContent)) As Boolean
 
         Dim result As Boolean
-        Dim Base As New GallaNor.CalibrationInfoType
+        Dim Base As New CalneZa.CalibrationInfoType
 
         Dim index As Integer = ECTDevicesXMLClassObj.GetDevice_Index(DeviceFileFullPathWithMultiDeviceIDIFRequired)
         Dim device_name As String

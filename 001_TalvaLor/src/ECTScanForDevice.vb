@@ -30,7 +30,7 @@ Public Class ECTScanForDevice
         Dim Runner As Integer
         Dim exitcode As Boolean = False
         Dim sFileName As String
-        Dim bar1 As GallaNor.BarForm
+        Dim bar1 As CalneZa.BarForm
         Dim rowcount As Integer
         Dim SubDataSet As DataSet
         Dim SingleDevicePath As String
@@ -64,7 +64,7 @@ Public Class ECTScanForDevice
         Dim subdevicenumber As Integer = Multilastrowindex - MultiFirstRowindex + 1
         bar1 = Nothing
         If subdevicenumber > 1 Then
-            bar1 = New GallaNor.BarForm(DeviceKey)
+            bar1 = New CalneZa.BarForm(DeviceKey)
             bar1.Show()
             bar1.Refresh()
             bar1.SetMax(subdevicenumber, False)
@@ -100,7 +100,7 @@ Public Class ECTScanForDevice
                             ' Only row 0 of the header is compared. EcuInfoIsValid reflects the
                             ' last variant read, and keeps the caller's value if no variant was
                             ' read.
-                            If GallaNor.StringModule.StringaNonNull(SubDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("EcuInfo")) = lastproperty Then EcuInfoIsValid = True Else EcuInfoIsValid = False
+                            If CalneZa.StringModule.StringaNonNull(SubDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("EcuInfo")) = lastproperty Then EcuInfoIsValid = True Else EcuInfoIsValid = False
                         Else
                             EcuInfoIsValid = True
                         End If
@@ -162,7 +162,7 @@ Public Class ECTScanForDevice
                     Dim SelectorVariableSize As Integer = CType(row(c).Item("SelectorVariableSize"), Integer)
                     Dim SelectorVariableValue As Integer = CType(row(c).Item("SelectorVariableValue"), Integer)
                     If SelectorVariableOffset <> "" And SelectorVariableSize > 0 Then
-                        Dim StartAddress As New GallaNor.AddressS
+                        Dim StartAddress As New CalneZa.AddressS
                         StartAddress = IndirizzoAssolutoCalibrazioneSelezionataPerIndagineDescrittore(on_line_mode, ECTCommObj, ECTDevicesXMLClassObj, DeviceBaseName, db, category, Calibration1basedIndex)
                         If StartAddress.IsOK Then
                             Dim Offset = ECTCommObj.Get_XA_AMMStartAddress(on_line_mode, DeviceBaseName, row(c), "SelectorVariableOffset")
@@ -189,7 +189,7 @@ Public Class ECTScanForDevice
                 Catch ex As Exception
                     ' A failing row, such as one with a null selector field, is logged and the
                     ' loop moves on to the next calibration type.
-                    GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                    CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                 End Try
 
 
@@ -202,11 +202,11 @@ Public Class ECTScanForDevice
     ''' Returns the start address of the selected calibration among the download rows of the
     ''' category.
     ''' </summary>
-    Public Function IndirizzoAssolutoCalibrazioneSelezionataPerIndagineDescrittore(ByVal on_line_mode As Boolean, ByVal ECTCommObj As SyneBex, ByVal ECTDevicesXMLClassObj As DorroLio.EvmeLor, ByVal DeviceBaseName As String, ByVal db As DataSet, ByVal category As Integer, ByVal Calibration1basedIndex As Integer) As GallaNor.AddressS
-        Dim RetAddress As New GallaNor.AddressS
+    Public Function IndirizzoAssolutoCalibrazioneSelezionataPerIndagineDescrittore(ByVal on_line_mode As Boolean, ByVal ECTCommObj As SyneBex, ByVal ECTDevicesXMLClassObj As DorroLio.EvmeLor, ByVal DeviceBaseName As String, ByVal db As DataSet, ByVal category As Integer, ByVal Calibration1basedIndex As Integer) As CalneZa.AddressS
+        Dim RetAddress As New CalneZa.AddressS
         RetAddress.Initialize()
-        Dim someaddr As New GallaNor.AddressS
-        Dim tempaddr As New GallaNor.AddressS
+        Dim someaddr As New CalneZa.AddressS
+        Dim tempaddr As New CalneZa.AddressS
         ECTCommObj.ContenutoCampoGetPassSt(db)
         Dim cpvers As String = ECTCommObj.DevIDVAR.Item(DeviceBaseName).CpVersion
         ECTCommObj.ContenutoCampoCsiFromOpenedDatabase(db)
@@ -294,7 +294,7 @@ Public Class ECTScanForDevice
                         End If
                     End If
                 Catch ex As Exception
-                    GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                    CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                 End Try
             Next
         End If

@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 
 Public Class MyVarAddressAndSize
 	Implements ICloneable

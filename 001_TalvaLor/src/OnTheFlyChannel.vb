@@ -1,4 +1,5 @@
 Imports GallaNor
+Imports CalneZa
 
 ''' <summary>
 ''' Holds one channel or calibration value: its address, size, sign, float or string kind and
@@ -116,7 +117,7 @@ Public Class OnTheFlyChannel
                             valueIs_signed = CBool(Rw(0).Item("signed"))
 
                             If Rw(0).Table.Columns.Contains("ELFVarType") Then
-                                valueIs_float = GallaNor.EvneZa.IsFloat(Val(Rw(0).Item("ELFVarType")))
+                                valueIs_float = CalneZa.EvneZa.IsFloat(Val(Rw(0).Item("ELFVarType")))
                             Else
                                 valueIs_float = False
                             End If
@@ -289,7 +290,7 @@ Public Class OnTheFlyChannel
                         valueIs_signed = IsSigned(CShort(Val(Rw(0).Item("Type"))))
 
                         If Rw(0).Table.Columns.Contains("ELFVarType") Then
-                            valueIs_float = GallaNor.EvneZa.IsFloat(Val(Rw(0).Item("ELFVarType")))
+                            valueIs_float = CalneZa.EvneZa.IsFloat(Val(Rw(0).Item("ELFVarType")))
                         Else
                             valueIs_float = False
                         End If

@@ -2,11 +2,11 @@ Imports System.IO.File
 Imports System.Windows.Forms
 Imports System.Drawing
 Imports System.Math
-Imports GallaNor
-Imports GallaNor.EvneZa
-Imports GallaNor.StringModule
+Imports CalneZa
+Imports CalneZa.EvneZa
+Imports CalneZa.StringModule
 Imports System.IO
-Imports GallaNor.AddressS
+Imports CalneZa.AddressS
 Partial Public Class Programming
     Implements IDisposable
 

@@ -61,7 +61,7 @@ Partial Public Class Programming
         Dim TimeReset As Long = My.Computer.Clock.TickCount
 
 
-        Dim AddressTimeLeft As New GallaNor.AddressS
+        Dim AddressTimeLeft As New CalneZa.AddressS
         While True
             PrintBitRateLabel(DeviceName, OffBitRate)
 
@@ -522,7 +522,7 @@ elementoEND:
     Public Function TimeLeftCal(ByRef TimeLeft As TimeLeftType, DeviceName As String) As String
 
         Dim TimeLEFT_str As String
-        Dim AddressTimeLeft As GallaNor.AddressS
+        Dim AddressTimeLeft As CalneZa.AddressS
         Dim NumeroBytesLetto As Integer
 
 
@@ -531,7 +531,7 @@ elementoEND:
         Else
             AddressTimeLeft = _communication.IndirizzoSToAssolutoDaContenuto(StaticTableMode, DeviceName, "", "", TimeLeft.FieldContent, NumeroBytesLetto)
             If AddressTimeLeft.IsOK Then
-                TimeLEFT_str = GallaNor.StringModule.NUM_to_STRINGA_decimali(TimeLeft.Scaling.Bintoing_X(AddressTimeLeft.ReadOnlyAddressValue, NumeroBytesLetto, False), 1)
+                TimeLEFT_str = CalneZa.StringModule.NUM_to_STRINGA_decimali(TimeLeft.Scaling.Bintoing_X(AddressTimeLeft.ReadOnlyAddressValue, NumeroBytesLetto, False), 1)
             Else
                 TimeLEFT_str = "-1"
             End If
@@ -620,7 +620,7 @@ elementoEND:
 
             ' File number 5 is opened and closed on every call, so it must not be held open
             ' anywhere else while logging is on.
-            FileOpen(5, GallaNor.EvneZa.Directory_Log_File_ECT() & "\EC.log", OpenMode.Append)
+            FileOpen(5, CalneZa.EvneZa.Directory_Log_File_ECT() & "\EC.log", OpenMode.Append)
 
             PrintLine(5, t1 & stringa)
             FileClose(5)
@@ -630,7 +630,7 @@ elementoEND:
 
     Public Function EseguiIstruzioniSuDispositivoAusiliario(ByVal istruzioni() As Instruction, AuxDeviceName As String, Stage As String) As Boolean
         Dim active_stage As String
-        Dim INDIRIZZO_Assoluto As GallaNor.AddressS
+        Dim INDIRIZZO_Assoluto As CalneZa.AddressS
         Dim Byte_Scrivi() As Byte
         Dim KindirAbs As Integer
         Dim KindirAbsLettura As Integer
@@ -664,11 +664,11 @@ elementoEND:
                             _communication.SCO_WriteCAN_ArrayBytes_Versioni(AuxDeviceName, INDIRIZZO_Assoluto.ReadOnlyAddressValue, Byte_Scrivi, 1, 1)
                         End If
                     Case "pause".ToLower
-                        GallaNor.TimeModule.msPause(CInt(istruzioni(Record_indietro).Parameters(0)))
+                        CalneZa.TimeModule.msPause(CInt(istruzioni(Record_indietro).Parameters(0)))
 
                     Case "readInLoop".ToLower
                         If UCase(istruzioni(Record_indietro).Parameters(0)) = "AUXILIARYDEVICE" Then
-                            Dim IndirizzoLettura As New GallaNor.AddressS
+                            Dim IndirizzoLettura As New CalneZa.AddressS
                             IndirizzoLettura = _communication.IndirizzoSToAssolutoDaContenuto(True, AuxDeviceName, "", "", CStr(istruzioni(Record_indietro).Parameters(1)), KindirAbsLettura)
                             Dim valuetofind As Byte = CByte(istruzioni(Record_indietro).Parameters(2))
                             ' Parameter 3 is the polling limit in ms. Running past it returns

@@ -2,16 +2,17 @@ Option Explicit On
 Imports System.IO
 Imports System.Data
 Imports GallaNor
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.EvneZa
+Imports CalneZa
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.EvneZa
 Imports GallaNor.GeneralUtilsModule
 Imports GallaNor.PasswordModule
-Imports GallaNor.FileModule
+Imports CalneZa.FileModule
 Imports DorroLio.ECTDVConfModule
 Imports DorroLio.ECTDVConf_DatabaseVersionModule
 Imports DorroLio.ZenbeDor
 Imports DorroLio.EFIDbModule
-Imports GallaNor.FormAndControlModule
+Imports CalneZa.FormAndControlModule
 Partial Public Class Programming
     Implements IDisposable
 

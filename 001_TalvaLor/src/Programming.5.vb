@@ -1,6 +1,7 @@
 Imports DorroLio
 Imports ECTSCLibrary2
 Imports GallaNor
+Imports CalneZa
 Imports System.IO
 Imports System.Windows.Forms
 
@@ -105,7 +106,7 @@ Partial Public Class Programming
                     ' Rows are matched by comparing their ID with the binary file extension,
                     ' ignoring case, and only the first match is used. If no row matches, no row
                     ' values are read and every setting keeps its initial default.
-                    If UCase(CStr(FilaSelez(i)!ID)) = UCase(GallaNor.FileModule.GetFileExtWithoutDot(NomeCompletoFileBinario)) Then
+                    If UCase(CStr(FilaSelez(i)!ID)) = UCase(CalneZa.FileModule.GetFileExtWithoutDot(NomeCompletoFileBinario)) Then
                         'lo uso sempre o c'è merge o no 
                         TableRowSelez = FilaSelez(i)
                         Call _communication.GetOffLineAddressFromDbAndField(_communication.DevIDVAR(NomeDeviceTarget).ElfOriented, TableRowSelez, "XA_FlashStartAddress", FlashOffsetContent, FlashStartAddress, FlashEndoffsetAddress)
@@ -195,8 +196,8 @@ Partial Public Class Programming
                 ' False skips the transmission.
                 If UsareFileBinarioSenzaMerge Then
                     'per sicurezza metto (poi ci asconderà) anche il file secondo
-                    GallaNor.FileModule.dividi_nome_file(NomeCompletoFileBinario, NomeFileBinario, nomefileBin, estensioneNonUsata)
-                    GallaNor.FileModule.dividi_nome_file(NomeCompletoFileCalibrazioneOriginale, NomeFileBinario, nomeFileCalibOf, estensioneNonUsata)
+                    CalneZa.FileModule.dividi_nome_file(NomeCompletoFileBinario, NomeFileBinario, nomefileBin, estensioneNonUsata)
+                    CalneZa.FileModule.dividi_nome_file(NomeCompletoFileCalibrazioneOriginale, NomeFileBinario, nomeFileCalibOf, estensioneNonUsata)
 
                     MessaggioDaMostrare_InizioTrasmissione = GetMessaggio_frmStato(1, 90, " ") & nomemappa
                     MessaggioDaMostrare_ConfermaTrasmissione = GetMessaggio_frmStato(1, 91, " ")

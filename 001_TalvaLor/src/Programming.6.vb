@@ -8,13 +8,13 @@ Imports TalvaLor.DeviceProperties
 Imports System.IO
 Imports GallaNor.HardPasswordModule
 Imports GallaNor.StringModuleAC
-Imports GallaNor.DialogModule
-Imports GallaNor.VersionModule
-Imports GallaNor.RegistryUtilityModule
-Imports GallaNor.CommonModuleAC
+Imports CalneZa.DialogModule
+Imports CalneZa.VersionModule
+Imports CalneZa.RegistryUtilityModule
+Imports CalneZa.CommonModuleAC
 Imports GallaNor.UserFormModule
-Imports GallaNor.ProcessAndWindowModule
-Imports GallaNor.FileModule
+Imports CalneZa.ProcessAndWindowModule
+Imports CalneZa.FileModule
 
 
 Partial Public Class Programming
@@ -489,7 +489,7 @@ Partial Public Class Programming
     ''' ProgramExecProcess. Every early exit keeps 1, including an already running pseudoprogrammer
     ''' and a missing executable.
     ''' </summary>
-    Public Function LanciaPseudoProgrammerOAltro(ByVal owner As System.Windows.Forms.Form, FileFinaleOriginale As String, FileFinaleBinario As String, enviro() As GallaNor.CommonModuleAC.KeyValue, Programmer_id As Int32, ProtocolType As Int32, ForcedIP As String) As Integer
+    Public Function LanciaPseudoProgrammerOAltro(ByVal owner As System.Windows.Forms.Form, FileFinaleOriginale As String, FileFinaleBinario As String, enviro() As CalneZa.CommonModuleAC.KeyValue, Programmer_id As Int32, ProtocolType As Int32, ForcedIP As String) As Integer
         LanciaPseudoProgrammerOAltro = 1
 
         Dim PP_Class, PP_Win, PP_File, PP_Version As String
@@ -575,7 +575,7 @@ Partial Public Class Programming
                     MinimumVersion_ForDoIP_Support.Build = 12
                     MinimumVersion_ForDoIP_Support.Revision = 0
 
-                    If Not GallaNor.VersionModule.VersioneMaggioreOUguale_COMPLETA(PseudoProgrammer_version, MinimumVersion_ForDoIP_Support) Then
+                    If Not CalneZa.VersionModule.VersioneMaggioreOUguale_COMPLETA(PseudoProgrammer_version, MinimumVersion_ForDoIP_Support) Then
                         Filtered_Gestione_MsgBox(owner, _applicationMenu, _commonMenu, DialogTitle, MsgBoxStyle.OkOnly, 197, Nothing)
                         Exit Function
                     End If
@@ -614,7 +614,7 @@ Partial Public Class Programming
 
 
                 PrintLine(Buona, "[" & Serial_Sect_name & "]")
-                For Each Element As GallaNor.CommonModuleAC.KeyValue In enviro
+                For Each Element As CalneZa.CommonModuleAC.KeyValue In enviro
                     Dim stringa As String = Element.Key & "=" & Element.Value
                     PrintLine(Buona, stringa)
                 Next

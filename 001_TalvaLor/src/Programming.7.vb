@@ -1,7 +1,7 @@
 Imports DevComponents.DotNetBar.Controls
 Imports ECTCheckSumProvider
 Imports DorroLio
-Imports GallaNor
+Imports CalneZa
 Imports ECTSCLibrary
 
 Imports System.IO
@@ -172,7 +172,7 @@ Partial Public Class Programming
 
                     ' If the address cannot be resolved, nothing is written to the unit.
                     If Not MyCtrlWin_identification.VarAddressAndSize.VarSource(StaticTableMode).IsOK Then
-                        _communication.MessaggioProblemaComunicazione(nomefiledb, _commonMenu, LanguageCode, EvneZa.VoceDiDatabaseMenu(_commonMenu, "CommunicationErrorMessages", "DETAILED_ERROR_Reset_Address", DialogTitle, Nothing), False)
+                        _communication.MessaggioProblemaComunicazione(nomefiledb, _commonMenu, LanguageCode, CalneZa.EvneZa.VoceDiDatabaseMenu(_commonMenu, "CommunicationErrorMessages", "DETAILED_ERROR_Reset_Address", DialogTitle, Nothing), False)
                     Else
 
                         ' The value written is the constant 16, and the check on the reply below

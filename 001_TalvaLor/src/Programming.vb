@@ -2,20 +2,20 @@ Option Explicit On
 Option Infer Off
 
 Imports System.IO
-Imports GallaNor
+Imports CalneZa
 Imports DorroLio.EvmeLor
 Imports GallaNor.ConversionModule
 Imports GallaNor.CRCModule
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.EvneZa
-Imports GallaNor.BriraLix
-Imports GallaNor.FileModule
-Imports GallaNor.MessageModule
-Imports GallaNor.ProcessAndWindowModule
-Imports GallaNor.RegistryUtilityModule
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.EvneZa
+Imports CalneZa.BriraLix
+Imports CalneZa.FileModule
+Imports CalneZa.MessageModule
+Imports CalneZa.ProcessAndWindowModule
+Imports CalneZa.RegistryUtilityModule
 Imports GallaNor.RomModule
-Imports GallaNor.StringModule
-Imports GallaNor.TimeModule
+Imports CalneZa.StringModule
+Imports CalneZa.TimeModule
 Imports GallaNor.ECTMainModule
 
 Imports DorroLio.ZenbeDor
@@ -533,7 +533,7 @@ Partial Public Class Programming
                 ' This waits after the flash-erase acknowledge before the first length packet is
                 ' written.
                 If PausaMillesimiDopoAcknowledgeCancellazioneFlash > 0 Then
-                    GallaNor.TimeModule.DoubleMsPause(PausaMillesimiDopoAcknowledgeCancellazioneFlash)
+                    CalneZa.TimeModule.DoubleMsPause(PausaMillesimiDopoAcknowledgeCancellazioneFlash)
                 End If
                 header_lenWD = 2
 

@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 ''' <summary>
 ''' The Source is the random access generic source: in the Calibration file is a Connection To memory
 ''' </summary>

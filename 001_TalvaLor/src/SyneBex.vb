@@ -7,16 +7,17 @@ Imports System.Runtime.InteropServices
 
 Imports DorroLio.ZenbeDor
 Imports GallaNor
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.MathModule
-Imports GallaNor.MessageModule
-Imports GallaNor.FileModule
-Imports GallaNor.ProcessAndWindowModule
-Imports GallaNor.RegistryUtilityModule
-Imports GallaNor.StringModule
-Imports GallaNor.NetworkModule
-Imports GallaNor.TimeModule
-Imports GallaNor.EvneZa
+Imports CalneZa
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.MathModule
+Imports CalneZa.MessageModule
+Imports CalneZa.FileModule
+Imports CalneZa.ProcessAndWindowModule
+Imports CalneZa.RegistryUtilityModule
+Imports CalneZa.StringModule
+Imports CalneZa.NetworkModule
+Imports CalneZa.TimeModule
+Imports CalneZa.EvneZa
 
 ''' <summary>
 ''' Wraps the EcbClientDLL calls made by one client. Nearly every public SCO_ method takes
@@ -2655,18 +2656,18 @@ Download_From_ECU_Memory_bytes_error:
                     If (IsSigned(localcontrol.CustomConversionANDType)) Then
                         ' The signed range runs from -256^n/2 to 256^n/2 - 1, for example -128 to
                         ' 127 for one byte; the unsigned range runs from 0 to 256^n - 1.
-                        localcontrol.PotMinStrutturale_ING_scaled = -CDbl(EvneZa.SafePot(256, nbyte)) / 2
+                        localcontrol.PotMinStrutturale_ING_scaled = -CDbl(CalneZa.EvneZa.SafePot(256, nbyte)) / 2
                     End If
-                    localcontrol.PotMaxStrutturale_ING_scaled = CDbl(EvneZa.SafePot(256, nbyte)) - 1
+                    localcontrol.PotMaxStrutturale_ING_scaled = CDbl(CalneZa.EvneZa.SafePot(256, nbyte)) - 1
 
 
                     If (IsSigned(localcontrol.CustomConversionANDType)) Then
-                        localcontrol.PotMaxStrutturale_ING_scaled = EvneZa.SafePot(256, nbyte) / 2 - 1
+                        localcontrol.PotMaxStrutturale_ING_scaled = CalneZa.EvneZa.SafePot(256, nbyte) / 2 - 1
                     End If
 
 
-                    Dim mylimiteventoalto As Double = localcontrol.CustomScaling.Bintoing_X(EvneZa.ForcePositive(localcontrol.PotMinStrutturale_ING_scaled, nbyte, IsSigned(localcontrol.CustomConversionANDType)), nbyte, IsSigned(localcontrol.CustomConversionANDType))
-                    Dim mylimitepressoterrapressione As Double = localcontrol.CustomScaling.Bintoing_X(EvneZa.ForcePositive(localcontrol.PotMaxStrutturale_ING_scaled, nbyte, IsSigned(localcontrol.CustomConversionANDType)), nbyte, IsSigned(localcontrol.CustomConversionANDType))
+                    Dim mylimiteventoalto As Double = localcontrol.CustomScaling.Bintoing_X(CalneZa.EvneZa.ForcePositive(localcontrol.PotMinStrutturale_ING_scaled, nbyte, IsSigned(localcontrol.CustomConversionANDType)), nbyte, IsSigned(localcontrol.CustomConversionANDType))
+                    Dim mylimitepressoterrapressione As Double = localcontrol.CustomScaling.Bintoing_X(CalneZa.EvneZa.ForcePositive(localcontrol.PotMaxStrutturale_ING_scaled, nbyte, IsSigned(localcontrol.CustomConversionANDType)), nbyte, IsSigned(localcontrol.CustomConversionANDType))
                     Dim mylimitevento As Double
                     Dim mylimitepressoterra As Double
 

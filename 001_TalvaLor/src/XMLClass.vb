@@ -2,12 +2,12 @@ Imports System.IO.IsolatedStorage
 Imports System.Xml
 Imports System.IO
 Imports System.Windows.Forms
-Imports ecu = GallaNor.EvneZa
-Imports com = GallaNor.CommonModuleAC
-Imports ecs = GallaNor.BriraLix
-Imports fi = GallaNor.FileModule
-Imports xe = GallaNor.EvneZa
-Imports strmod = GallaNor.StringModule
+Imports ecu = CalneZa.EvneZa
+Imports com = CalneZa.CommonModuleAC
+Imports ecs = CalneZa.BriraLix
+Imports fi = CalneZa.FileModule
+Imports xe = CalneZa.EvneZa
+Imports strmod = CalneZa.StringModule
 
 Public Class XMLClass
     Implements IDisposable
@@ -359,7 +359,7 @@ Public Class XMLClass
             ''verifica formale campi delle tabelle del dataset''
             ''''''''''''''''''''''''''''''''''''''''''''''''''''''
             Try
-                Call GallaNor.DataSetUtilitiesModule.VerificaFormaleCampiDelleTabelleDelDataset(db)
+                Call CalneZa.DataSetUtilitiesModule.VerificaFormaleCampiDelleTabelleDelDataset(db)
             Catch ex As Exception
                 com.SuperDebugPrint("catch: " & ex.Message)
                 ecu.InstantErrorLog("Device XML read - can't verify db:" & XMLFIleName, True)
@@ -384,7 +384,7 @@ Public Class XMLClass
                     Dim priorItemPest = ""
                     Dim parolaOk As Boolean
                     While True
-                        Dim cmdsPAR As New GallaNor.CommonModuleAC.FrmCustomInputBox_var_type
+                        Dim cmdsPAR As New CalneZa.CommonModuleAC.FrmCustomInputBox_var_type
                         With cmdsPAR
                             .Prompt = "Password:"
                             .titolo = "Password"
@@ -394,7 +394,7 @@ Public Class XMLClass
                             .multiline = False
                             .ParolaMode = True
                         End With
-                        Dim myFrmcustominputbox = New GallaNor.frmCustomInputBox
+                        Dim myFrmcustominputbox = New CalneZa.frmCustomInputBox
                         myFrmcustominputbox.frmCustomInputBox_var = cmdsPAR
                         myFrmcustominputbox.caricoValori(Nothing, "")
                         myFrmcustominputbox.ShowDialog()
@@ -754,7 +754,7 @@ Public Class XMLClass
         If aptu Then
             If aptuP = "" Then
                 Do
-                    Dim cmdsPAR As New GallaNor.CommonModuleAC.FrmCustomInputBox_var_type
+                    Dim cmdsPAR As New CalneZa.CommonModuleAC.FrmCustomInputBox_var_type
                     With cmdsPAR
                         .Prompt = "Input password:"
                         .titolo = "Password"
@@ -764,7 +764,7 @@ Public Class XMLClass
                         .multiline = False
                         .ParolaMode = True
                     End With
-                    Dim myFrmcustominputbox = New GallaNor.frmCustomInputBox
+                    Dim myFrmcustominputbox = New CalneZa.frmCustomInputBox
                     myFrmcustominputbox.frmCustomInputBox_var = cmdsPAR
                     myFrmcustominputbox.caricoValori(Nothing, "")
                     myFrmcustominputbox.ShowDialog()
@@ -780,7 +780,7 @@ Public Class XMLClass
                 If aPav <> "" Then
                     Dim apav1 = ""
                     Do
-                        Dim cmdsPAR As New GallaNor.CommonModuleAC.FrmCustomInputBox_var_type
+                        Dim cmdsPAR As New CalneZa.CommonModuleAC.FrmCustomInputBox_var_type
                         With cmdsPAR
                             .Prompt = "Input password again:"
                             .titolo = "Password"
@@ -790,7 +790,7 @@ Public Class XMLClass
                             .multiline = False
                             .ParolaMode = True
                         End With
-                        Dim myFrmcustominputbox = New GallaNor.frmCustomInputBox
+                        Dim myFrmcustominputbox = New CalneZa.frmCustomInputBox
                         myFrmcustominputbox.frmCustomInputBox_var = cmdsPAR
                         myFrmcustominputbox.caricoValori(Nothing, "")
                         myFrmcustominputbox.ShowDialog()
@@ -881,7 +881,7 @@ Public Class XMLClass
             If successo Then
                 cpi = 14
                 bpi = 1
-                If GallaNor.MathModule.valore_dei_bit(buffer(cpi + 1), bpi, bpi, False) = 1 Then
+                If CalneZa.MathModule.valore_dei_bit(buffer(cpi + 1), bpi, bpi, False) = 1 Then
                     UtenteConAbilitazioni = True
                 Else
                     UtenteConAbilitazioni = False

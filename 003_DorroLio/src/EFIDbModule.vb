@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
-Imports GallaNor
+Imports CalneZa
 
 ''' <summary>
 ''' Shared helpers for the protected settings databases, data-set loading and grid binding, file

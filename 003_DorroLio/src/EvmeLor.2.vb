@@ -3,7 +3,7 @@
 Imports System.Drawing
 Imports System.IO
 Imports System.Windows.Forms
-Imports GallaNor
+Imports CalneZa
 Imports RemoteDeviceManagementInterface
 
 #End Region

@@ -1,8 +1,8 @@
 Imports System.Data.OleDb, System.IO
 
-Imports GallaNor.EvneZa
-Imports GallaNor.FileModule
-Imports GallaNor.StringModule
+Imports CalneZa.EvneZa
+Imports CalneZa.FileModule
+Imports CalneZa.StringModule
 
 
 Partial Public Class EvmeLor

@@ -1,12 +1,12 @@
 Imports System.IO
 Imports System.Windows.Forms
 Imports RemoteDeviceManagementInterface
-Imports GallaNor
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.StringModule
-Imports GallaNor.FileModule
-Imports GallaNor.RegistryUtilityModule
-Imports GallaNor.EvneZa
+Imports CalneZa
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.StringModule
+Imports CalneZa.FileModule
+Imports CalneZa.RegistryUtilityModule
+Imports CalneZa.EvneZa
 
 Partial Public Class EvmeLor
     Implements IDisposable

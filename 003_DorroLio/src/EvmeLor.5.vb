@@ -1,5 +1,5 @@
 Imports RemoteDeviceManagementInterface
-Imports GallaNor
+Imports CalneZa
 Imports System.IO
 Imports System.Windows.Forms
 
@@ -52,7 +52,7 @@ Partial Public Class EvmeLor
 
                 'indi qui vado a riscrivere nell'apposito spazio la versione originale
 
-                Dim myversion As New GallaNor.VersionModule.MyVersion
+                Dim myversion As New CalneZa.VersionModule.MyVersion
                 Dim mydt As DataTable = db.Tables("Version")
                 ' The Tables indexer returns Nothing for a missing table, so mydt is read only
                 ' after Contains. An empty Version table leaves myversion at its defaults.

@@ -1,6 +1,6 @@
 Imports System.IO
 Imports System.Windows.Forms
-Imports GallaNor
+Imports CalneZa
 
 Partial Public Class EvmeLor
 

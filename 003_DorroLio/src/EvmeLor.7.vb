@@ -1,8 +1,8 @@
 Imports System.Data.SqlClient
 Imports System.IO
-Imports GallaNor.StringModule
+Imports CalneZa.StringModule
 Imports GallaNor.Interface_SO_Functions
-Imports GallaNor
+Imports CalneZa
 Imports ECTSCLibrary2.ClassDirectory
 Imports ECTSCLibrary2.VersionModule
 Imports ECTSCLibrary2.UIDModule
@@ -22,7 +22,7 @@ Partial Public Class EvmeLor
     Sub New()
         _localXmlHandler = New XMLClass()
 
-        _datasetCache = New GallaNor.DatasetDictionary(10) ' cache per 10 input file diversi
+        _datasetCache = New CalneZa.DatasetDictionary(10) ' cache per 10 input file diversi
 
     End Sub
 

@@ -1,5 +1,5 @@
 Imports System.IO
-Imports GallaNor
+Imports CalneZa
 Imports RemoteDeviceManagementInterface
 
 Partial Public Class EvmeLor

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Data
 Imports Microsoft.Win32
 Imports DorroLio.EKB
-Imports GallaNor.StringModule
+Imports CalneZa.StringModule
 Imports GallaNor.GraphicUtilityModule
 Imports DorroLio.DataSetUtilityModule
 Imports RemoteDeviceManagementInterface
@@ -55,7 +55,7 @@ Partial Public Class EvmeLor
                             ' The copy is detached from the source DataSet, which lets it be added
                             ' to a new DataSet.
                             settingDataTable = sourceDbDataSet.Tables("Settings").Copy
-                            GallaNor.DataSetUtilitiesModule.CopyTables(sourceDbDataSet.Tables("Settings"), settingDataTable, "")
+                            CalneZa.DataSetUtilitiesModule.CopyTables(sourceDbDataSet.Tables("Settings"), settingDataTable, "")
 
                             Dim destDataSet As New DataSet
                             destDataSet.DataSetName = Path.GetFileNameWithoutExtension(databaseFileName)
@@ -68,7 +68,7 @@ Partial Public Class EvmeLor
 
                     ' Controlla se il file .XDBX è stato correttamente salvato rispetto al template
                     If Not File.Exists(databaseFileName) Then
-                        Dim templatePath As String = GallaNor.EvneZa.GET_Directory_Installation_ECT("")
+                        Dim templatePath As String = CalneZa.EvneZa.GET_Directory_Installation_ECT("")
                         If File.Exists(templatePath & "\Templates\Template.XDBX") Then
 
 
@@ -180,7 +180,7 @@ Partial Public Class EvmeLor
             Dim username As String = ""
             Dim GroupIDTrovato As Boolean = False
             Try
-                username = CType(GallaNor.RegistryUtilityModule.GetJalriRiaSettingRegistryValue(False, "UserName", "DEFAULT"), String)
+                username = CType(CalneZa.RegistryUtilityModule.GetJalriRiaSettingRegistryValue(False, "UserName", "DEFAULT"), String)
             Catch ex As Exception
 
             End Try
@@ -195,12 +195,12 @@ Partial Public Class EvmeLor
             If GroupIDTrovato AndAlso IsInt(GroupID) Then
                 Dim MyGroupID As Integer = Convert.ToInt32(GroupID)
 
-                If System.IO.File.Exists(GallaNor.EvneZa.Nome_File_Memorizzazione_ConversionFormulas) Then
+                If System.IO.File.Exists(CalneZa.EvneZa.Nome_File_Memorizzazione_ConversionFormulas) Then
 
 
                     Dim ConversionFormulasDbDataSet As New DataSet
                     ConversionFormulasDbDataSet.DataSetName = "ConversionFormulaDb"
-                    If MyReadXML_general(MyRemotableinterface, AlterParameter, ConversionFormulasDbDataSet, GallaNor.EvneZa.Nome_File_Memorizzazione_ConversionFormulas, FileTrovato, IsProtected) Then
+                    If MyReadXML_general(MyRemotableinterface, AlterParameter, ConversionFormulasDbDataSet, CalneZa.EvneZa.Nome_File_Memorizzazione_ConversionFormulas, FileTrovato, IsProtected) Then
                         ApplyConversionFormula(DbDataSet, ConversionFormulasDbDataSet, MyGroupID)
                         ConversionFormulasDbDataSet.Dispose()
                         AdjustConversionFormulaResult = True

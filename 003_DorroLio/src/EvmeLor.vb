@@ -1,6 +1,6 @@
 Imports System.IO
 Imports System.Windows.Forms
-Imports GallaNor
+Imports CalneZa
 
 <System.Runtime.InteropServices.ComVisible(False)>
 Partial Public Class EvmeLor
@@ -287,7 +287,7 @@ Partial Public Class EvmeLor
 
         ' The list is reloaded from disk each time, so unsaved changes in the old
         ' DevicesDataSet are discarded.
-        LocDLIXPath = GallaNor.EvneZa.GET_Directory_Data_ECT("") & "\DEVICE\"
+        LocDLIXPath = CalneZa.EvneZa.GET_Directory_Data_ECT("") & "\DEVICE\"
 
         _deviceDlixPath = LocDLIXPath & "Device.DLIX"
         _ansiXmlFileName = LocDLIXPath & "Devices.xml"

@@ -1,9 +1,9 @@
-Imports GallaNor.DataSetUtilitiesModule
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.FileModule
-Imports GallaNor.StringModule
-Imports GallaNor.ProcessAndWindowModule
-Imports GallaNor.EvneZa
+Imports CalneZa.DataSetUtilitiesModule
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.FileModule
+Imports CalneZa.StringModule
+Imports CalneZa.ProcessAndWindowModule
+Imports CalneZa.EvneZa
 
 Partial Public Class EvmeLor : Implements IDisposable
 

@@ -1,4 +1,4 @@
-Imports GallaNor.StringModule
+Imports CalneZa.StringModule
 
 Public Module ZenbeDor
 
@@ -14,7 +14,7 @@ Public Module ZenbeDor
     ''' Row 0 of CAN_Id must exist and both flag columns must hold values, or CBool throws. Run
     ''' AggiungiCampiIdEsteso first so the columns are there.
     ''' </summary>
-    Public Sub AssegnaFlagIDEsteso(ByVal LocalDataSet As DataSet, ByVal devidvar_TMP As GallaNor.DeviceMapClass, ByVal LineString_Application As String, ByVal LineString_Kernel As String, ByRef modificato As Boolean)
+    Public Sub AssegnaFlagIDEsteso(ByVal LocalDataSet As DataSet, ByVal devidvar_TMP As CalneZa.DeviceMapClass, ByVal LineString_Application As String, ByVal LineString_Kernel As String, ByRef modificato As Boolean)
         devidvar_TMP.App_Extended_CAN_Id_Flag = CBool(LocalDataSet.Tables("CAN_Id").Rows(0)("App_Extended_CAN_Id_Flag"))
         devidvar_TMP.Kernel_Extended_CAN_Id_Flag = CBool(LocalDataSet.Tables("CAN_Id").Rows(0)("Kernel_Extended_CAN_Id_Flag"))
         'logica  se kline azzera flag (nel db il flag verrà ignorato)
@@ -38,7 +38,7 @@ Public Module ZenbeDor
     ''' the undecoded values. Calling this twice would split values that are already split and
     ''' overwrite the DB_ copies with them.
     ''' </summary>
-    Public Sub EstrapolaDatiDaIdEsteso(ByVal devidvar_TMP As GallaNor.DeviceMapClass)
+    Public Sub EstrapolaDatiDaIdEsteso(ByVal devidvar_TMP As CalneZa.DeviceMapClass)
         'in creazione id non è esteso, e vengono usati id (flag)
         devidvar_TMP.DB_AskBaseCANId_Application = devidvar_TMP.AskBaseCANId_Application
         devidvar_TMP.DB_AnswerBaseCANId_Application = devidvar_TMP.AnswerBaseCANId_Application
@@ -49,21 +49,21 @@ Public Module ZenbeDor
         Dim ms18Application As Integer
         If devidvar_TMP.App_Extended_CAN_Id_Flag Then
             'QUI SOTTRAGO 512 al MS18BITS che arrivano dal DB, per ottenere l'ID CAN dinamico con cui poi si+è adattato l'id di comunicazione
-            GallaNor.EvneZa.EstrapolaDatiDaIdEstesoSingolo(devidvar_TMP.AskBaseCANId_Application, idApplication, ms18Application)
+            CalneZa.EvneZa.EstrapolaDatiDaIdEstesoSingolo(devidvar_TMP.AskBaseCANId_Application, idApplication, ms18Application)
             devidvar_TMP.AskBaseCANId_Application = idApplication
             ' For the application only the ask ID's high part is kept. The kernel below keeps
             ' one for each direction.
             devidvar_TMP.Extended_CAN_Id_MS18BITS_Application = ms18Application
-            GallaNor.EvneZa.EstrapolaDatiDaIdEstesoSingolo(devidvar_TMP.AnswerBaseCANId_Application, idApplication, ms18Application)
+            CalneZa.EvneZa.EstrapolaDatiDaIdEstesoSingolo(devidvar_TMP.AnswerBaseCANId_Application, idApplication, ms18Application)
             devidvar_TMP.AnswerBaseCANId_Application = idApplication
         End If
         Dim idKernel As Integer
         Dim ms18Kernel As Integer
         If devidvar_TMP.Kernel_Extended_CAN_Id_Flag Then
-            GallaNor.EvneZa.EstrapolaDatiDaIdEstesoSingolo(devidvar_TMP.AskBaseCANId_Kernel, idKernel, ms18Kernel)
+            CalneZa.EvneZa.EstrapolaDatiDaIdEstesoSingolo(devidvar_TMP.AskBaseCANId_Kernel, idKernel, ms18Kernel)
             devidvar_TMP.AskBaseCANId_Kernel = idKernel
             devidvar_TMP.Extended_CAN_Id_MS18BITS_Kernel_ToECU = ms18Kernel
-            GallaNor.EvneZa.EstrapolaDatiDaIdEstesoSingolo(devidvar_TMP.AnswerBaseCANId_Kernel, idKernel, ms18Kernel)
+            CalneZa.EvneZa.EstrapolaDatiDaIdEstesoSingolo(devidvar_TMP.AnswerBaseCANId_Kernel, idKernel, ms18Kernel)
             devidvar_TMP.AnswerBaseCANId_Kernel = idKernel
             devidvar_TMP.Extended_CAN_Id_MS18BITS_Kernel_ToPC = ms18Kernel
         End If
@@ -143,19 +143,19 @@ Public Module ZenbeDor
             result1 = ""
             Dim startInd As Integer
             Dim lenStr As Integer
-            GallaNor.StringModule.EstrapolaStringaFraDelimitatori(1, Valore, "e(", ")", result1, startInd, lenStr, True)
+            CalneZa.StringModule.EstrapolaStringaFraDelimitatori(1, Valore, "e(", ")", result1, startInd, lenStr, True)
             If result1 <> "" Then
                 LeftChar = Left(result1, 1)
 
                 If IsNumeric(LeftChar) Then
                     If InStr(UCase(result1), "0X") = 1 Then
-                        If GallaNor.StringModule.ValidEsa0x(result1) Then
-                            valoreTrovato = GallaNor.StringModule.ValTollerante_EsaDecSeparatori(result1, False)
+                        If CalneZa.StringModule.ValidEsa0x(result1) Then
+                            valoreTrovato = CalneZa.StringModule.ValTollerante_EsaDecSeparatori(result1, False)
                             trovato = True
                         End If
                     Else
                         Dim flagErrore As Boolean
-                        valoreTrovato = GallaNor.StringModule.ValTollerante_EsaDecSeparatori(result1, flagErrore)
+                        valoreTrovato = CalneZa.StringModule.ValTollerante_EsaDecSeparatori(result1, flagErrore)
                         trovato = Not flagErrore
                     End If
                 End If

@@ -5,12 +5,12 @@ Imports TalvaLor.SyneBex
 Imports TalvaLor.EvneZa
 Imports DorroLio.EvmeLor
 Imports DorroLio.EFIDbModule
-Imports GallaNor
-Imports GallaNor.DataSetUtilitiesModule
-Imports GallaNor.MathModule
-Imports GallaNor.MessageModule
-Imports GallaNor.StringModule
-Imports GallaNor.RegistryUtilityModule
+Imports CalneZa
+Imports CalneZa.DataSetUtilitiesModule
+Imports CalneZa.MathModule
+Imports CalneZa.MessageModule
+Imports CalneZa.StringModule
+Imports CalneZa.RegistryUtilityModule
 Imports RemoteDeviceManagementInterface
 
 Public Class ECT
@@ -1870,7 +1870,7 @@ Public Class ECT
             Return False
          End If
 
-         Dim retAddress As GallaNor.AddressS
+         Dim retAddress As CalneZa.AddressS
          retAddress = activeServerNode.ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(communicationStarted, deviceKey, False, True)
          If retAddress.IsOK Then
             address = retAddress.ReadOnlyAddressValue

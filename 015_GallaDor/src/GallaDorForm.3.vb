@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Data.OleDb
 Imports System.Data
-Imports GallaNor.CommonModuleAC
+Imports CalneZa.CommonModuleAC
 
 Partial Public Class GallaDorForm
 
@@ -49,7 +49,7 @@ Partial Public Class GallaDorForm
             ventolino = (20 * DpiXScalingFactor)
         End With
 
-        MruList = New GallaNor.MRU(My.Application.Info.ProductName, OpenDatabase, 10)
+        MruList = New CalneZa.MRU(My.Application.Info.ProductName, OpenDatabase, 10)
 
         _pendingStatusText = ""
 
@@ -175,7 +175,7 @@ Partial Public Class GallaDorForm
                 _pendingStatusText = CurrentDisplayOrder()
                 Tabella.Visible = SetItVisible
                 With Tabella
-                    Dim TextDimension_ As SizeF = GallaNor.StringModule.DimensionestringaGenerico(Tabella.CreateGraphics(), "Mg", Tabella.Font)
+                    Dim TextDimension_ As SizeF = CalneZa.StringModule.DimensionestringaGenerico(Tabella.CreateGraphics(), "Mg", Tabella.Font)
                     ' The row height is the height of "Mg" plus 4 px, never below diciottino. For
                     ' example, 13 px text gives 17, which is raised to 18 at 96 DPI.
                     Dim DesiredHeightRow_ As Integer = TextDimension_.Height + 4
@@ -194,7 +194,7 @@ Partial Public Class GallaDorForm
                     ' and the grid is hidden anyway.
                     If Not Tabella.DataSource Is Nothing Then Tabella.DataBindings.Clear()
                 Catch ex As Exception
-                    GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                    CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                     'giusto per evitare ripercussioni quando l'elemento non è visibile per qualche motivo, cosě non esplode
                     'in exception di NON definiti dal DataSource / dataBindings in generale
                 End Try

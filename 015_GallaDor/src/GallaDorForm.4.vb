@@ -1,11 +1,11 @@
 Imports System.Text
 Imports DevComponents.DotNetBar.SuperGrid
 Imports DorroLio.EFIDbModule
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.DataSetUtilitiesModule
-Imports GallaNor.FileModule
-Imports GallaNor.FormAndControlModule
-Imports GallaNor.StringModule
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.DataSetUtilitiesModule
+Imports CalneZa.FileModule
+Imports CalneZa.FormAndControlModule
+Imports CalneZa.StringModule
 Imports ECTSCLibrary2.XML
 
 Partial Public Class GallaDorForm

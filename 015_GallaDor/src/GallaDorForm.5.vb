@@ -20,7 +20,7 @@ Partial Public Class GallaDorForm
         MyElab9 = ""
         NomeFileSolo9 = ""
         EstensioneFileSolo9 = ""
-        GallaNor.FileModule.dividi_nome_file(LocalDatabaseFileName, MyElab9, NomeFileSolo9, EstensioneFileSolo9)
+        CalneZa.FileModule.dividi_nome_file(LocalDatabaseFileName, MyElab9, NomeFileSolo9, EstensioneFileSolo9)
         Try
             ' Committing changes on the caller's dataset removes rows marked Deleted and clears
             ' row states before the copy is made. Any failure here is ignored.
@@ -37,7 +37,7 @@ Partial Public Class GallaDorForm
             Catch ex As Exception
             End Try
         End If
-        GallaNor.DataSetUtilitiesModule.CleanUpDataset(MyNewDataSet)
+        CalneZa.DataSetUtilitiesModule.CleanUpDataset(MyNewDataSet)
         Select Case UCase(EstensioneFileSolo9)
             Case "XML", "SDBX", "PRLX", "DLIX"
                 ' The schema is written with the data so column types survive a reload. The
@@ -107,7 +107,7 @@ Partial Public Class GallaDorForm
                     ReDim MyFieldDataDim(0 To MyDataSet.Tables(LipC - 1).Columns.Count)
                     For LipR = 1 To MyDataSet.Tables(LipC - 1).Columns.Count
                         MyFieldNames(LipR) = MyDataSet.Tables(LipC - 1).Columns(LipR - 1).Caption
-                        MyFieldDataType(LipR) = GallaNor.CommonModuleAC.DBEFIdbTypeNumber(MyDataSet.Tables(LipC - 1).Columns(LipR - 1).DataType.ToString)
+                        MyFieldDataType(LipR) = CalneZa.CommonModuleAC.DBEFIdbTypeNumber(MyDataSet.Tables(LipC - 1).Columns(LipR - 1).DataType.ToString)
                         Select Case (MyFieldDataType(LipR))
                             Case 10  '"datatext,20"
                                 ' Text fields (type 10) are always given size 255 instead of the
@@ -146,8 +146,8 @@ Partial Public Class GallaDorForm
                                         Else
                                             ' The decimal separator is forced to "."; any comma
                                             ' left over is replaced afterwards.
-                                            MyRecordMatrix(LipR, LipV) = GallaNor.StringModule.NUM_to_STRINGA_decimali_significativi(CDbl(MyDataSet.Tables(LipC - 1).Rows(LipV - 1).Item(LipR - 1)), 10, ".")
-                                            GallaNor.StringModule.SostituisciStringa(MyRecordMatrix(LipR, LipV), ",", ".")
+                                            MyRecordMatrix(LipR, LipV) = CalneZa.StringModule.NUM_to_STRINGA_decimali_significativi(CDbl(MyDataSet.Tables(LipC - 1).Rows(LipV - 1).Item(LipR - 1)), 10, ".")
+                                            CalneZa.StringModule.SostituisciStringa(MyRecordMatrix(LipR, LipV), ",", ".")
                                         End If
                                     Case 10   ' text maxlen
                                         If IsDBNull(MyDataSet.Tables(LipC - 1).Rows(LipV - 1).Item(LipR - 1)) Then
@@ -295,7 +295,7 @@ Partial Public Class GallaDorForm
     Public Function AggiungiCampo(NameV As String, TypeV As Integer) As DataColumn
         Dim R As DataColumn
         Dim MyType As Type
-        MyType = Type.GetType(GallaNor.CommonModuleAC.DBMsTypeName(TypeV))
+        MyType = Type.GetType(CalneZa.CommonModuleAC.DBMsTypeName(TypeV))
         R = New DataColumn(NameV, MyType)
         R.Caption = NameV
         Select Case TypeV
@@ -559,7 +559,7 @@ Partial Public Class GallaDorForm
                 ' aggiungere il filler
                 Dim tblTarget As DataTable
                 tblTarget = MyDataSet.Tables(NW)
-                GallaNor.DataSetUtilitiesModule.AddFillerToTable(tblTarget)
+                CalneZa.DataSetUtilitiesModule.AddFillerToTable(tblTarget)
                 RaiseEvent TableAdded()
             Else
                 MsgBox("Table: '" & NW & "' already exists", MsgBoxStyle.OkOnly, "!")
@@ -589,8 +589,8 @@ Partial Public Class GallaDorForm
     Public Function NomeTabellaPulito(NomeTabella As String) As String
         Dim R As String
         R = NomeTabella
-        Call GallaNor.StringModule.SostituisciStringa(R, " ?", "")
-        Call GallaNor.StringModule.SostituisciStringa(R, " !", "")
+        Call CalneZa.StringModule.SostituisciStringa(R, " ?", "")
+        Call CalneZa.StringModule.SostituisciStringa(R, " !", "")
         NomeTabellaPulito = R
     End Function
 

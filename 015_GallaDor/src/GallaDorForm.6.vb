@@ -1,7 +1,7 @@
 Imports System.IO
-Imports GallaNor.StringModule
-Imports GallaNor.VersionModule
-Imports GallaNor.FileModule
+Imports CalneZa.StringModule
+Imports CalneZa.VersionModule
+Imports CalneZa.FileModule
 Imports System.Text
 Imports FileDialogModule
 

@@ -1,5 +1,5 @@
 Imports System.Xml.Serialization
-Imports GallaNor
+Imports CalneZa
 
 Partial Public Class GallaDorForm
     Inherits UserControl

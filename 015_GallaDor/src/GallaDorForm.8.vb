@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 
 Partial Public Class GallaDorForm
     Inherits System.Windows.Forms.UserControl

@@ -18,7 +18,7 @@ Partial Public Class GallaDorForm
     ''' handlers from the old one and attaches them to the new one. Setting it to Nothing leaves no
     ''' handler attached.
     ''' </summary>
-    Private WithEvents MruList As GallaNor.MRU
+    Private WithEvents MruList As CalneZa.MRU
     ''' <summary>
     ''' Both indexes default to 0, which reads the same as the first record and first field before
     ''' anything is selected.

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using MDFReader34;
 
-using GallaNor;
+using CalneZa;
 
 namespace ElneTix
 {

@@ -147,7 +147,7 @@ namespace ElneTix
             }
             catch (Exception ex)
             {
-                GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message);
+                CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message);
                 error = MDFReader34.MDFReadError.generalReadError;
             }
 

@@ -1,6 +1,6 @@
 using System;
 using System.IO;
-using GallaNor;
+using CalneZa;
 
 namespace ElneTix
 {

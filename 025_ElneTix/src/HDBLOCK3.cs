@@ -1,4 +1,4 @@
-using GallaNor;
+using CalneZa;
 using System;
 using System.IO;
 using System.Text;
@@ -115,7 +115,7 @@ namespace ElneTix
             }
             catch (Exception ex)
             {
-                GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message);
+                CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message);
                 error = MDFReader34.MDFReadError.generalReadError;
             }
             return (error == MDFReader34.MDFReadError.ok);

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Globalization;
 using System.IO;
 using System.Text;
-using GallaNor;
+using CalneZa;
 using System.Windows.Forms;
 
 using Microsoft.VisualBasic;
@@ -566,7 +566,7 @@ namespace ElneTix
                         string[] strtemporanea = strinit.Split('/');
                         if (strtemporanea.Length == 3)
                         {
-                            if (!GallaNor.StringModule.IsInt(strtemporanea[0]))
+                            if (!CalneZa.StringModule.IsInt(strtemporanea[0]))
                             {
                                 if (strtemporanea[0].ToLower().StartsWith("avr"))
                                     strtemporanea[0] = "avril";

@@ -1,4 +1,4 @@
-using GallaNor;
+using CalneZa;
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -97,7 +97,7 @@ namespace ElneTix
             }
             catch (Exception ex)
             {
-                GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message);
+                CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message);
                 _error = MDFReadError.fileReadError;
                 return false;
             }
@@ -113,7 +113,7 @@ namespace ElneTix
             }
             catch (Exception ex)
             {
-                GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message);
+                CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message);
                 _error = MDFReadError.generalReadError;
                 return false;
             }
@@ -191,7 +191,7 @@ namespace ElneTix
                 { int.TryParse(_fileIdentifier.Substring(0, 1), out _versionNumber.major); }
                 catch (Exception ex)
                 {
-                    GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message);
+                    CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message);
                     _versionNumber.major = 0;
                 }
 
@@ -199,14 +199,14 @@ namespace ElneTix
                 { int.TryParse(_fileIdentifier.Substring(2, 1), out _versionNumber.minor); }
                 catch (Exception ex)
                 {
-                    GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message);
+                    CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message);
                     _versionNumber.minor = 0;
                 }
                 try
                 { int.TryParse(_fileIdentifier.Substring(3, 1), out _versionNumber.revision); }
                 catch (Exception ex)
                 {
-                    GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message);
+                    CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message);
                     _versionNumber.revision = 0;
                 }
 
@@ -230,7 +230,7 @@ namespace ElneTix
             }
             catch (Exception ex)
             {
-                GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message);
+                CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message);
                 _error = MDFReadError.generalReadError;
             }
             return (this._error == MDFReadError.ok);

@@ -5,7 +5,7 @@ using System.Data;
 using System.Linq;
 using System.Text;
 using CommonStructures;
-using GallaNor;
+using CalneZa;
 using System.IO;
 using System.Xml;
 using bravelia.MDF;

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using Microsoft.VisualBasic;
 using ECTASAP2;
-using GallaNor;
+using CalneZa;
 using ECTSCLibrary2;
 
 namespace ElneTix

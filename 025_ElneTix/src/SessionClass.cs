@@ -4,7 +4,7 @@ using System.Data;
 using System.IO;
 using System.Text;
 using System.Windows.Forms;
-using GallaNor;
+using CalneZa;
 using ECTSCLibrary2;
 
 namespace ElneTix

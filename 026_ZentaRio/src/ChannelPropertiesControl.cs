@@ -193,7 +193,7 @@ namespace ZentaRio
             }
             catch (Exception ex)
             {
-                GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message);
+                CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message);
             }
         }
 

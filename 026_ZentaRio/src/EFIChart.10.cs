@@ -9,7 +9,7 @@ using System.Windows.Forms;
 using System.Globalization;
 using System.Text.RegularExpressions;
 using Microsoft.VisualBasic;
-using GallaNor;
+using CalneZa;
 using ElneTix;
 using AlsaVo;
 using Arction.WinForms.Charting;
@@ -95,7 +95,7 @@ namespace ZentaRio
                                         // TimeAndFrequencyStaticClass.GetTolleranzaTempi(), so two
                                         // timestamps closer than it count as the same sample
                                         // instant.
-                                        if (GallaNor.MathModule.uguaglianzaTollerante(V_XValues[i], V_RefXValues[j], TimeAndFrequencyStaticClass.GetTolleranzaTempi()))
+                                        if (CalneZa.MathModule.uguaglianzaTollerante(V_XValues[i], V_RefXValues[j], TimeAndFrequencyStaticClass.GetTolleranzaTempi()))
                                         {
                                             Finded = true;
                                             break;
@@ -125,7 +125,7 @@ namespace ZentaRio
                                     bool Finded = false;
                                     for (int j = (V_RefXValues.Length - 1); j >= 0; j -= 1)
                                     {
-                                        if (GallaNor.MathModule.uguaglianzaTollerante(V_XValues[i], V_RefXValues[j], TimeAndFrequencyStaticClass.GetTolleranzaTempi()))
+                                        if (CalneZa.MathModule.uguaglianzaTollerante(V_XValues[i], V_RefXValues[j], TimeAndFrequencyStaticClass.GetTolleranzaTempi()))
                                         {
                                             Finded = true;
                                             break;
@@ -591,7 +591,7 @@ namespace ZentaRio
             ListaCanaliCompattata = true;
             ApplySeriesRowVisibility();
             var settings = SettingsStaticClass.ApplicationLevelSettingsObj;
-            settings.SetGeneralSetting("CompactChannels_Enabled", new GallaNor.JalroTec(true.ToString()));
+            settings.SetGeneralSetting("CompactChannels_Enabled", new CalneZa.JalroTec(true.ToString()));
             // Aggiornamento del QuickGrid
             SeriesDataGrid_SelectionChanged_ForQuickGrid_Code();
         }
@@ -604,7 +604,7 @@ namespace ZentaRio
             ApplySeriesRowVisibility();
             RefreshCursorValues(-1);
             var settings = SettingsStaticClass.ApplicationLevelSettingsObj;
-            settings.SetGeneralSetting("CompactChannels_Enabled", new GallaNor.JalroTec(false.ToString()));
+            settings.SetGeneralSetting("CompactChannels_Enabled", new CalneZa.JalroTec(false.ToString()));
             // Aggiornamento del QuickGrid
             SeriesDataGrid_SelectionChanged_ForQuickGrid_Code();
         }
@@ -617,7 +617,7 @@ namespace ZentaRio
             ListaDettagliCompattata = true;
             ApplySeriesRowVisibility();
             var settings = SettingsStaticClass.ApplicationLevelSettingsObj;
-            settings.SetGeneralSetting("CompactChannelDetails_Enabled", new GallaNor.JalroTec(true.ToString()));
+            settings.SetGeneralSetting("CompactChannelDetails_Enabled", new CalneZa.JalroTec(true.ToString()));
         }
 
         public void EspandiDettagli()
@@ -628,7 +628,7 @@ namespace ZentaRio
             ListaDettagliCompattata = false;
             ApplySeriesRowVisibility();
             var settings = SettingsStaticClass.ApplicationLevelSettingsObj;
-            settings.SetGeneralSetting("CompactChannelDetails_Enabled", new GallaNor.JalroTec(false.ToString()));
+            settings.SetGeneralSetting("CompactChannelDetails_Enabled", new CalneZa.JalroTec(false.ToString()));
         }
 
         /// <summary>

@@ -6,7 +6,7 @@ using System.Windows.Forms;
 using Arction.WinForms.Charting;
 using Arction.WinForms.Charting.Axes;
 using Microsoft.VisualBasic;
-using GallaNor;
+using CalneZa;
 using ECTChartLibrary;
 using ElneTix;
 using System.IO;
@@ -273,7 +273,7 @@ namespace ZentaRio
             string _SessioneFile = "";
             if (ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("CommonLayout", false.ToString()).settingValue == true.ToString())
             {
-                _SessioneFile = GallaNor.EvneZa.Directory_Common_ECT() + "\\DefaultLayoutCatalog" + catalogFileExtension;
+                _SessioneFile = CalneZa.EvneZa.Directory_Common_ECT() + "\\DefaultLayoutCatalog" + catalogFileExtension;
             }
             else
             {
@@ -379,7 +379,7 @@ namespace ZentaRio
             // available.
             if (ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("CommonLayout", false.ToString()).settingValue == true.ToString() || ChartName[0] == "")
             {
-                _SessioneFile = GallaNor.EvneZa.Directory_Common_ECT() + "\\DefaultLayoutCatalog" + catalogFileExtension;
+                _SessioneFile = CalneZa.EvneZa.Directory_Common_ECT() + "\\DefaultLayoutCatalog" + catalogFileExtension;
             }
             else
             {

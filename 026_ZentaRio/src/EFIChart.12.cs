@@ -7,7 +7,7 @@ using System.Text;
 using System.Windows.Forms;
 using DevComponents.DotNetBar.Controls;
 using DevComponents.DotNetBar;
-using GallaNor;
+using CalneZa;
 using ElneTix;
 using Microsoft.VisualBasic;
 using System.Data.Common;

@@ -4,7 +4,7 @@ using ECTChartLibrary;
 
 using ElneTix;
 
-using GallaNor;
+using CalneZa;
 
 using static ElneTix.CommonEnums;
 

@@ -13,7 +13,7 @@ using Arction.WinForms.Charting.Titles;
 using Arction.WinForms.Charting.Views.ViewXY;
 using ElneTix;
 using ECTChartLibrary;
-using GallaNor;
+using CalneZa;
 using ECTSCLibrary2;
 using Microsoft.VisualBasic;
 using DataSetWrappers;

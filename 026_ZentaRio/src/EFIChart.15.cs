@@ -12,7 +12,7 @@ using Arction.WinForms.Charting.Axes;
 using Arction.WinForms.Charting.Titles;
 using Microsoft.VisualBasic.CompilerServices;
 using RemotableChartValueGetSetInterface;
-using GallaNor;
+using CalneZa;
 using System.Xml.Serialization;
 using ECTSCLibrary2;
 using Microsoft.VisualBasic;

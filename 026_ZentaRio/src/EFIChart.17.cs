@@ -8,7 +8,7 @@ using System.IO;
 using System.Windows.Forms;
 using DevComponents.DotNetBar;
 using ElneTix;
-using GallaNor;
+using CalneZa;
 using ElneTix.CommonEnums;
 using ElneTix.CommonStructures;
 using DevComponents.DotNetBar.Controls;
@@ -204,7 +204,7 @@ namespace ZentaRio
                     // When the formatted time collapses to "00.", the duration is shown instead in
                     // seconds with significant decimals.
                     if (durata == "00.")
-                        txt = txt + LanguageAndUIStaticClass.Tr("Total_duration") + ":   " + GallaNor.StringModule.NUM_to_STRINGA_decimali_significativi(Duration[(int)side], ElneTix.TimeAndFrequencyStaticClass.tolleranzaTempiCifre, ".") + " s\r\n";
+                        txt = txt + LanguageAndUIStaticClass.Tr("Total_duration") + ":   " + CalneZa.StringModule.NUM_to_STRINGA_decimali_significativi(Duration[(int)side], ElneTix.TimeAndFrequencyStaticClass.tolleranzaTempiCifre, ".") + " s\r\n";
                     else
                         txt = txt + LanguageAndUIStaticClass.Tr("Total_duration") + ":   " + durata + "\r\n";
                 }
@@ -250,7 +250,7 @@ namespace ZentaRio
 				bool maggiore = false;
 				string durata = ProjectLibrary.StringTimeFromSeconds(Duration[(int)side], ref maggiore);
                 if (durata == "00.")
-                    txt = txt + LanguageAndUIStaticClass.Tr("Total_duration") + ":   " + GallaNor.StringModule.NUM_to_STRINGA_decimali_significativi(Duration[(int)side], ElneTix.TimeAndFrequencyStaticClass.tolleranzaTempiCifre, ".") + " s\r\n";
+                    txt = txt + LanguageAndUIStaticClass.Tr("Total_duration") + ":   " + CalneZa.StringModule.NUM_to_STRINGA_decimali_significativi(Duration[(int)side], ElneTix.TimeAndFrequencyStaticClass.tolleranzaTempiCifre, ".") + " s\r\n";
                 else
                     txt = txt + LanguageAndUIStaticClass.Tr("Total_duration") + ":   " + durata + "\r\n";
                 count = 0;

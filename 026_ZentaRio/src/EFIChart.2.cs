@@ -9,7 +9,7 @@ using Arction.WinForms.Charting;
 using Arction.WinForms.Charting.Axes;
 using Arction.WinForms.Charting.Annotations;
 using Arction.WinForms.Charting.Views.ViewXY;
-using GallaNor;
+using CalneZa;
 using ElneTix;
 
 namespace ZentaRio

@@ -1,4 +1,4 @@
-using GallaNor;
+using CalneZa;
 using BRISATIXChartLibrary;
 using ElneTix;
 using System;

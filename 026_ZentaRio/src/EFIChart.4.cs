@@ -17,7 +17,7 @@ using DevComponents.DotNetBar.Menus;
 using ElneTix;
 using ZentaRio;
 using ECTChartLibrary;
-using GallaNor;
+using CalneZa;
 using ECTSCLibrary2;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;

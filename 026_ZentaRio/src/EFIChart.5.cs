@@ -7,7 +7,7 @@ namespace ZentaRio
     using Arction.WinForms.Charting.Views.ViewXY;
     using ElneTix;
     using BRISATIXChartLibrary;
-    using GallaNor;
+    using CalneZa;
     using ECTSCLibrary2;
     using Microsoft.VisualBasic;
     using System;

@@ -3,7 +3,7 @@ using System.Text;
 using System.Drawing;
 using System.Collections.Generic;
 using System.Windows.Forms;
-using GallaNor;
+using CalneZa;
 using ElneTix;
 using System.Linq;
 using DevComponents.DotNetBar;
@@ -101,7 +101,7 @@ namespace ZentaRio
                 if (this.mainChart.ViewXY.XAxes[0].ValueType == AxisValueType.Time)
                 {
                     bool istime = false;
-                    string mk = GallaNor.StringModule.NUM_to_STRINGA_decimali_significativi(this.primaryCursor.ValueAtXAxis, TimeAndFrequencyStaticClass.tolleranzaTempiCifre, ".");
+                    string mk = CalneZa.StringModule.NUM_to_STRINGA_decimali_significativi(this.primaryCursor.ValueAtXAxis, TimeAndFrequencyStaticClass.tolleranzaTempiCifre, ".");
                     if (this.Duration[0] > 0d)
                     {
 
@@ -145,7 +145,7 @@ namespace ZentaRio
 
                     if (this.mainChart.ViewXY.XAxes[0].ValueType == AxisValueType.Time)
                     {
-                        string m2k = GallaNor.StringModule.NUM_to_STRINGA_decimali_significativi(this.Cursor2.ValueAtXAxis, TimeAndFrequencyStaticClass.tolleranzaTempiCifre, ".");
+                        string m2k = CalneZa.StringModule.NUM_to_STRINGA_decimali_significativi(this.Cursor2.ValueAtXAxis, TimeAndFrequencyStaticClass.tolleranzaTempiCifre, ".");
                         if (this.Duration[0] > 0d)
                         {
 
@@ -178,7 +178,7 @@ namespace ZentaRio
                     }
                     // The difference is cursor 2 minus cursor 1, so it is negative when cursor 2
                     // is left of cursor 1.
-                    string k2k = GallaNor.StringModule.NUM_to_STRINGA_decimali_significativi(this.Cursor2.ValueAtXAxis - this.primaryCursor.ValueAtXAxis, TimeAndFrequencyStaticClass.tolleranzaTempiCifre, ".");
+                    string k2k = CalneZa.StringModule.NUM_to_STRINGA_decimali_significativi(this.Cursor2.ValueAtXAxis - this.primaryCursor.ValueAtXAxis, TimeAndFrequencyStaticClass.tolleranzaTempiCifre, ".");
 
                     if (this.Duration[0] > 0d)
                     {
@@ -221,9 +221,9 @@ namespace ZentaRio
             // Holds one title line counter per segment, so a segment index of 10 or more would
             // fall outside the array.
             int[] pos = new int[10];
-            int padding = (int)(float)GallaNor.FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier);
-            Font font = new Font("Lucida console", scale * (float)GallaNor.FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier), FontStyle.Regular);
-            SizeF size = GallaNor.StringModule.DimensionestringaGenerico(this.CreateGraphics(), "Ag", font);
+            int padding = (int)(float)CalneZa.FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier);
+            Font font = new Font("Lucida console", scale * (float)CalneZa.FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier), FontStyle.Regular);
+            SizeF size = CalneZa.StringModule.DimensionestringaGenerico(this.CreateGraphics(), "Ag", font);
             // Line height is measured on "Ag" to cover ascenders and descenders, then divided by
             // the same factor used for the title fonts.
             int lineheight = (int)((float)size.Height / this.c4ROJF6vINu);
@@ -472,7 +472,7 @@ namespace ZentaRio
                             lholdTitle_1.Color = System.Drawing.Color.White;
                             lholdTitle_1.Fill.Color = ChartTools.CalcGradient(System.Drawing.Color.FromArgb(200, System.Drawing.Color.White), System.Drawing.Color.FromArgb(200, cref), 50d);
                             lholdTitle_1.Fill.GradientColor = ChartTools.CalcGradient(System.Drawing.Color.FromArgb(200, System.Drawing.Color.Black), System.Drawing.Color.FromArgb(200, cref), 50d);
-                            lholdTitle_1.Font = new Font("Lucida console", scale * (float)GallaNor.FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / this.c4ROJF6vINu, FontStyle.Regular);
+                            lholdTitle_1.Font = new Font("Lucida console", scale * (float)CalneZa.FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / this.c4ROJF6vINu, FontStyle.Regular);
                             // Titles stack downward from the middle of their segment, one line per
                             // visible channel of that segment, in grid row order.
                             PointIntXY point = new Arction.WinForms.Charting.PointIntXY(0, -(this.SegmentOffsets[segment] / 2) + margintop + xStart + pos[segment] * lineheight);

@@ -4,7 +4,7 @@ using Arction.WinForms.Charting.SeriesXY;
 using Arction.WinForms.Charting.Views.ViewXY;
 using ElneTix;
 using IxbeLiaLibrary;
-using GallaNor;
+using CalneZa;
 using System;
 using System.Collections.Generic;
 using System.Drawing;

@@ -16,7 +16,7 @@ using Arction.WinForms.Charting.Views.ViewXY;
 using Arction.WinForms.Charting.ViewsLayout;
 using Arction.WinForms.Charting.LineStyles;
 using DevComponents.DotNetBar;
-using GallaNor;
+using CalneZa;
 using DevComponents.DotNetBar.Controls;
 
 
@@ -499,7 +499,7 @@ namespace ZentaRio
                     LabelsNumberFormat = "0",
                     LabelsAngle = 90,
                     LabelsVisible = false,
-                    LabelsFont = new System.Drawing.Font(Font.FontFamily, (float)GallaNor.FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / screenBasedMultiplier, System.Drawing.FontStyle.Regular),
+                    LabelsFont = new System.Drawing.Font(Font.FontFamily, (float)CalneZa.FontModule.GetCustomFontSize(ProjectLibrary.screenBasedMultiplier) / screenBasedMultiplier, System.Drawing.FontStyle.Regular),
                     Minimum = 0,
                     Maximum = 1,
                     MajorDivTickStyle = { Visible = false },

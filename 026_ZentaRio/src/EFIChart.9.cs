@@ -26,7 +26,7 @@ namespace ZentaRio {
                 // usable reference.
                 if (ownerForm.WindowState != FormWindowState.Minimized) {
                     if (sizerWidth > (this.Width / 3.0) * 2) {
-                        SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("SplitContainerPropChart_VSplitterDistance", new GallaNor.JalroTec(((int)((this.Width / 3.0) * 2)).ToString()));
+                        SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("SplitContainerPropChart_VSplitterDistance", new CalneZa.JalroTec(((int)((this.Width / 3.0) * 2)).ToString()));
                         int.TryParse(SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("SplitContainerPropChart_VSplitterDistance", "0").settingValue, out sizerWidth);
                     }
                 }
@@ -386,7 +386,7 @@ namespace ZentaRio {
                     SRate[7] = 200;
                     string miaTerzaStringa = "";
                     for (int i = 7; i >= 0; i = i - 1) {
-                        miaTerzaStringa = miaTerzaStringa + GallaNor.StringModule.NUM_to_STRINGA_decimali_significativi(SRate[i], ElneTix.TimeAndFrequencyStaticClass.tolleranzaTempiCifre, ".") + "; ";
+                        miaTerzaStringa = miaTerzaStringa + CalneZa.StringModule.NUM_to_STRINGA_decimali_significativi(SRate[i], ElneTix.TimeAndFrequencyStaticClass.tolleranzaTempiCifre, ".") + "; ";
                     }
                     miaTerzaStringa = miaTerzaStringa.Trim();
                     NewSamplingRate = PickSamplingRate(NewSamplingRate, miaTerzaStringa);

@@ -5,7 +5,7 @@ using System.Drawing;
 using System.Windows.Forms;
 using Arction.WinForms.Charting;
 using DevComponents.DotNetBar;
-using GallaNor;
+using CalneZa;
 using ElneTix;
 using DataSetWrappers;
 
@@ -381,7 +381,7 @@ namespace ZentaRio
 
             // Rows size to their displayed content on scaled screens or when the computed font
             // size falls below 9, so scaled text is not clipped by the default row height.
-            if ((double)ProjectLibrary.screenBasedMultiplier > 1 || GallaNor.FontModule.RecalcCustomFontSize(ProjectLibrary.screenBasedMultiplier) < 9)
+            if ((double)ProjectLibrary.screenBasedMultiplier > 1 || CalneZa.FontModule.RecalcCustomFontSize(ProjectLibrary.screenBasedMultiplier) < 9)
             {
                 this.seriesGrid.AutoSizeRowsMode = DataGridViewAutoSizeRowsMode.DisplayedCells;
             }
@@ -426,7 +426,7 @@ namespace ZentaRio
 
             // The default channel properties file takes the mode's index extension, so the two
             // modes keep separate default files.
-            channelHistoryFilePath = GallaNor.EvneZa.Directory_Common_ECT() + "\\DefaultChannelProperties" + indexFileExtension;
+            channelHistoryFilePath = CalneZa.EvneZa.Directory_Common_ECT() + "\\DefaultChannelProperties" + indexFileExtension;
 
             highlightColors[0] =  Color.FromArgb(150, Color.Red) ;
             highlightColors[1] =  Color.FromArgb(150, Color.Yellow) ;
@@ -444,7 +444,7 @@ namespace ZentaRio
             // The X range change is raised before the fonts and charts are set up, so listeners
             // must cope with charts that are not built yet.
             RaiseXRangeChanged();
-            fontScale = GallaNor.FontModule.FontScale();
+            fontScale = CalneZa.FontModule.FontScale();
             // Label fonts are divided by the system font scale, so a scale of 1.25 turns a
             // 10-point label into 8 points and keeps the on-screen size close to the unscaled
             // layout.

@@ -12,7 +12,7 @@ using Arction.WinForms.Charting.LineSeries;
 using Arction.WinForms.Charting.SeriesXY;
 using ValnoTix;
 using ElneTix;
-using GallaNor;
+using CalneZa;
 using RemotableChartValueGetSetInterface;
 using ECTChartLibrary;
 

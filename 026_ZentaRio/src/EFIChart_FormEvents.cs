@@ -4,7 +4,7 @@ using System.Windows.Forms;
 
 using ElneTix;
 
-using GallaNor;
+using CalneZa;
 
 namespace ZentaRio
 {
@@ -460,8 +460,8 @@ namespace ZentaRio
 				// The chosen extension and folder are saved before writing, so the next export
 				// opens with the same type and place. SaveToFile picks the format from the file
 				// name.
-				SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("PictureExtension", new GallaNor.JalroTec(System.IO.Path.GetExtension(newPath).ToUpper().Replace(".", "")));
-				SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("PictureDirectory", new GallaNor.JalroTec(System.IO.Path.GetDirectoryName(newPath)));
+				SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("PictureExtension", new CalneZa.JalroTec(System.IO.Path.GetExtension(newPath).ToUpper().Replace(".", "")));
+				SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("PictureDirectory", new CalneZa.JalroTec(System.IO.Path.GetDirectoryName(newPath)));
 				this.mainChart.SaveToFile(newPath);
 			}
 		}

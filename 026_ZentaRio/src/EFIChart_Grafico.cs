@@ -9,7 +9,7 @@ using Arction.WinForms.Charting.Views.ViewXY;
 
 using ElneTix;
 
-using GallaNor;
+using CalneZa;
 
 using Microsoft.VisualBasic;
 

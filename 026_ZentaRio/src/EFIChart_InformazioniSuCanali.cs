@@ -7,7 +7,7 @@ using Arction.WinForms.Charting;
 
 using ElneTix;
 
-using GallaNor;
+using CalneZa;
 
 namespace ZentaRio
 {
@@ -29,8 +29,8 @@ namespace ZentaRio
 			string GridSortedColumnName = this.seriesGrid.SortedColumn.Name;
 			int GridSortOrder = (int)this.seriesGrid.SortOrder;
 
-			SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("SeriesDataGrid_SortedColumnName", new GallaNor.JalroTec(GridSortedColumnName));
-			SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("SeriesDataGrid_SortOrder", new GallaNor.JalroTec(GridSortOrder));
+			SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("SeriesDataGrid_SortedColumnName", new CalneZa.JalroTec(GridSortedColumnName));
+			SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("SeriesDataGrid_SortOrder", new CalneZa.JalroTec(GridSortOrder));
 
 			this.BeginPrimaryChartUpdate();
 			this.RefreshCursorValues(-1);

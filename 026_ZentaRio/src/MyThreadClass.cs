@@ -1,5 +1,5 @@
 using System;
-using GallaNor;
+using CalneZa;
 using RemotableChartValueGetSetInterface;
 
 namespace ZentaRio;

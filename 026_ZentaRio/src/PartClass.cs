@@ -13,11 +13,12 @@ using System.Runtime.Serialization.Formatters.Binary;
 using System.Windows.Forms;
 using System.ComponentModel.Design;
 using GallaNor;
+using CalneZa;
 using ElneTix;
 using Microsoft.VisualBasic;
 using static Microsoft.VisualBasic.Strings;
-using static GallaNor.CommonModuleAC;
-using static GallaNor.StringModule;
+using static CalneZa.CommonModuleAC;
+using static CalneZa.StringModule;
 
 namespace ZentaRio
 {

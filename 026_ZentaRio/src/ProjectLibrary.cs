@@ -4,7 +4,7 @@ using System.Drawing;
 using System.Text;
 using System.Windows.Forms;
 using ElneTix;
-using GallaNor;
+using CalneZa;
 using RemotableChartValueGetSetInterface;
 
 namespace ZentaRio;

@@ -147,7 +147,7 @@ namespace ZentaRio
                     int loopTo = StringArray.Length - 1;
                     for (int c = 1; c <= loopTo; c++)
                     {
-                        if (!(GallaNor.StringModule.IsInt(StringArray[c].Trim()) | string.IsNullOrEmpty(StringArray[c].Trim())))
+                        if (!(CalneZa.StringModule.IsInt(StringArray[c].Trim()) | string.IsNullOrEmpty(StringArray[c].Trim())))
                         {
                             IsAllInteger = false;
                             break;
@@ -334,7 +334,7 @@ namespace ZentaRio
                 }
                 catch (Exception ex)
                 {
-                    GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message);
+                    CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message);
                     var parametriErrore = new string[] { nomeFileCSV, ex.Message };
                     return false;
                 }
@@ -377,7 +377,7 @@ namespace ZentaRio
                 }
                 catch (Exception ex)
                 {
-                    GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message);
+                    CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message);
                     var parametriErrore = new string[] { nomefilemdf, ex.Message };
                     return false;
                 }

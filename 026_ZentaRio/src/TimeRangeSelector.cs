@@ -4,7 +4,7 @@ using Arction.WinForms.Charting.EventMarkers;
 using Arction.WinForms.Charting.SeriesXY;
 using ElneTix;
 using ZentaRio.Properties;
-using GallaNor;
+using CalneZa;
 using Microsoft.VisualBasic;
 using System;
 using System.Collections;

@@ -1,6 +1,6 @@
 using DevComponents.DotNetBar.SuperGrid;
 using ElneTix;
-using GallaNor;
+using CalneZa;
 using EvteLio.Properties;
 using System;
 using System.Data;

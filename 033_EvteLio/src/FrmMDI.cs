@@ -1,5 +1,5 @@
 using ECTSCLibrary2;
-using GallaNor;
+using CalneZa;
 using ElneTix;
 using System;
 using System.Diagnostics;

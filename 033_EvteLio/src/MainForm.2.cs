@@ -3,7 +3,7 @@ using DevComponents.Editors.DateTimeAdv;
 using DevComponents.DotNetBar.SuperGrid;
 using ElneTix;
 using ZentaRio;
-using GallaNor;
+using CalneZa;
 using System;
 using System.Collections.Generic;
 using System.Drawing;

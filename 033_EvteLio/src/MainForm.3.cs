@@ -2,6 +2,7 @@ using DevComponents.DotNetBar;
 using DevComponents.DotNetBar.SuperGrid;
 using ElneTix;
 using GallaNor;
+using CalneZa;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -719,8 +720,8 @@ namespace EvteLio
 			chart.GeSideCalculatedXLimits(SIDE.Main, ref newMin, ref newMax);
 			// If the new record gives the same X range within 1e-6, the cursors return to their
 			// previous X. Otherwise the view is reset and the cursors are centred.
-			if (GallaNor.MathModule.uguaglianzaTollerante(newMin, minimumX, 1E-06)
-				&& GallaNor.MathModule.uguaglianzaTollerante(newMax, maximumX, 1E-06))
+			if (CalneZa.MathModule.uguaglianzaTollerante(newMin, minimumX, 1E-06)
+				&& CalneZa.MathModule.uguaglianzaTollerante(newMax, maximumX, 1E-06))
 			{
 				chart.RecalcActiveChannelCount();
 				chart.UpdateSeriesDataGrid(false);
@@ -857,7 +858,7 @@ namespace EvteLio
 					}
 					catch (Exception ex)
 					{
-						GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message);
+						CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message);
 					}
 				}
 			}
@@ -875,11 +876,11 @@ namespace EvteLio
 
 		private void LaunchChartingTool(string fileName)
 		{
-			string rawDataRoot = GallaNor.EvneZa.GET_Directory_Installation_ECT("Bin");
+			string rawDataRoot = CalneZa.EvneZa.GET_Directory_Installation_ECT("Bin");
 
 			if (File.Exists(Path.Combine(rawDataRoot, "WelneRex.exe")))
 			{
-				GallaNor.ProcessAndWindowModule.ExecProcess(Path.Combine(rawDataRoot,
+				CalneZa.ProcessAndWindowModule.ExecProcess(Path.Combine(rawDataRoot,
 				 "WelneRex.exe", fileName), "", false);
 
 			}

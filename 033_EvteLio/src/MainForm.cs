@@ -15,6 +15,7 @@ using DevComponents.DotNetBar.SuperGrid.Style;
 using DevComponents.DotNetBar.Controls;
 
 using GallaNor;
+using CalneZa;
 using ElneTix;
 using ECTServer;
 using DorroLio;
@@ -452,7 +453,7 @@ namespace EvteLio
 
 							drTable["EFIID"] = ProjectLibrary.MyOscilloscope.deviceEFIID;
 							drTable["IsNumeric"] = true;
-							drTable["Isfloat"] = GallaNor.EvneZa.IsFloat(Convert.ToByte(dR[0]["ELFVarType"]));
+							drTable["Isfloat"] = CalneZa.EvneZa.IsFloat(Convert.ToByte(dR[0]["ELFVarType"]));
 							drTable["DataRecordCount"] = 0;
 							drTable["VariableSamplingRate"] = 0;
 							drTable["AverageSamplingRate"] = 0;

@@ -4,6 +4,7 @@ using System.Data;
 using System.Globalization;
 using ElneTix;
 using GallaNor;
+using CalneZa;
 using static ProjectLibrary;
 
 namespace EvteLio

@@ -9,7 +9,7 @@ using System.Text;
 using System.Windows.Forms;
 using ElneTix;
 using DorroLio;
-using GallaNor;
+using CalneZa;
 using EvteLio.Properties;
 using ECTServer;
 using Microsoft.VisualBasic;
@@ -38,7 +38,7 @@ namespace EvteLio
 			CommonModuleAC.Register_WM_ECTDN_x();
 			ProjectLibrary.HookObj = new RemoteDeviceManagementStartStopClass();
 			ProjectLibrary.HookObj.InitRemoting(ref ProjectLibrary.MyRemotableInterface);
-			ProjectLibrary.EvmeLorACObj = new GallaNor.EvmeLor();
+			ProjectLibrary.EvmeLorACObj = new DorroLio.EvmeLor();
 			// GetAppTitle also fills MyVersion and AssemblyName as a side effect, so those stay
 			// empty until this line runs.
 			LanguageAndUIStaticClass.AppTitle = ProjectLibrary.GetAppTitle(asm);
@@ -649,7 +649,7 @@ namespace EvteLio
 
 		public static IRemotableChartValueGetSetInterface MyRemotableInterfaceAC = null;
 
-		public static GallaNor.EvmeLor EvmeLorACObj = null;
+		public static DorroLio.EvmeLor EvmeLorACObj = null;
 
 		public static string MENU_SDB = "ECTOscilloscope";
 

@@ -7,6 +7,7 @@ using System.Globalization;
 using System.IO;
 using System.Windows.Forms;
 using GallaNor;
+using CalneZa;
 using Arction.WinForms.Charting;
 using DevComponents.DotNetBar;
 using DevComponents.DotNetBar.SuperGrid;
@@ -762,7 +763,7 @@ namespace EvteLio
                     }
                     catch (Exception ex)
                     {
-                        GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message);
+                        CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message);
                     }
                 }
             }

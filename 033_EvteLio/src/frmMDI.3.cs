@@ -2,7 +2,7 @@ using DevComponents.DotNetBar;
 using DevComponents.DotNetBar.SuperGrid;
 using ElneTix;
 using ZentaRio;
-using GallaNor;
+using CalneZa;
 using EvteLio.Properties;
 using System;
 using System.Data;
@@ -149,7 +149,7 @@ namespace EvteLio
             }
             catch (Exception err)
             {
-              GallaNor.CommonModuleAC.SuperDebugPrint(err.Message);
+              CalneZa.CommonModuleAC.SuperDebugPrint(err.Message);
             }
         }
 
@@ -359,7 +359,7 @@ namespace EvteLio
           }
           catch (Exception err)
           {
-            GallaNor.CommonModuleAC.SuperDebugPrint(err.Message);
+            CalneZa.CommonModuleAC.SuperDebugPrint(err.Message);
           }
         }
 

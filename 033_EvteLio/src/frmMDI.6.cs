@@ -3,6 +3,7 @@ using DevComponents.DotNetBar.SuperGrid;
 using ElneTix;
 using ZentaRio;
 using GallaNor;
+using CalneZa;
 using ECTServer;
 using Microsoft.VisualBasic;
 using System;

@@ -1,5 +1,5 @@
 using ElneTix;
-using GallaNor;
+using CalneZa;
 using System;
 using System.Collections.Generic;
 using System.Drawing;

@@ -1,6 +1,6 @@
 using ElneTix;
 using ZentaRio;
-using GallaNor;
+using CalneZa;
 using System;
 using System.Windows.Forms;
 

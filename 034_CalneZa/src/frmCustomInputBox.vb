@@ -40,7 +40,7 @@ Public Class frmCustomInputBox
     Public Sub caricoValori(ByVal applicationmenu As DataSet, ByVal Linguasel As String)
         'Carica il testo nella form personalizzata
         'Imposto la lingua della videata
-        If Not applicationmenu Is Nothing Then CommonModuleAC.Carico_lingua_form(applicationmenu, Linguasel, Me, Me.Name, False)
+        If Not applicationmenu Is Nothing Then EvneZa.Carico_lingua_form(applicationmenu, Linguasel, Me, Me.Name, False)
 
         'Questa è la subroutine del caricamento dei valori per la inputbox personalizzata
         With frmCustomInputBox_var

@@ -1,6 +1,6 @@
 using System;
 using System.Windows.Forms;
-using GallaNor;
+using CalneZa;
 
 namespace ChartingLauncher
 {

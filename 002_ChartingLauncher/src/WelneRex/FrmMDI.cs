@@ -43,7 +43,7 @@ namespace WelneRex
         private string csvHeaderFieldName;
         private RemotableChartValueGetSetStartStop.RemotableChartValueGetSetStartStopClass remotingStartStop;
         private RemotableChartValueGetSetInterface.IRemotableChartValueGetSetInterface remotableChartValues;
-        private GallaNor.EvmeLor sharedData;
+        private DorroLio.EvmeLor sharedData;
         private ProjectLibrary projectLibrary;
         private ZentaRio.ELVENOChart chart;
         private IContainer components;
@@ -222,21 +222,21 @@ namespace WelneRex
             components = null;
             InitializeComponent();
             operationInProgress = false;
-            float fontScale = GallaNor.FontModule.FontScale();
+            float fontScale = CalneZa.FontModule.FontScale();
             ProjectLibrary.screenBasedMultiplier = ECTSCLibrary2.screenInfo.GetScreenBasedMultiplier(this);
-            GallaNor.CommonModuleAC.Register_WM_ECTDN_x();
+            CalneZa.CommonModuleAC.Register_WM_ECTDN_x();
             remotingStartStop = new RemotableChartValueGetSetStartStop.RemotableChartValueGetSetStartStopClass();
             remotingStartStop.InitRemoting(ref remotableChartValues);
-            sharedData = new GallaNor.EvmeLor();
+            sharedData = new DorroLio.EvmeLor();
             // Inizializza la classe di gestione progetti
             projectLibrary = new ProjectLibrary();
             ElneTix.LanguageAndUIStaticClass.MacroCaricaLinguaForm(this, Name, false, ProjectLibrary.screenBasedMultiplier);
             // Inizializzo lo static property per accedere comodamente dall'esterno alle impostazioni dell'applicazione
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj = new GallaNor.ECTGPSettings(
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj = new CalneZa.ECTGPSettings(
                 Environment.SpecialFolder.ApplicationData, Assembly.GetExecutingAssembly().GetName().Name);
 
             // When the main menu module is running, ask to notify it
-            if (!GallaNor.ProcessAndWindowModule.MainManuModuleIsNOTRunning())
+            if (!CalneZa.ProcessAndWindowModule.MainManuModuleIsNOTRunning())
             {
                 // Flag 1 requests a notification. It is moved to 2 only after the chart is built,
                 // so the timer does not notify the main menu before the form can answer.
@@ -545,7 +545,7 @@ namespace WelneRex
                     cursorWidth5Menu.Checked = true;
                     break;
                 default:
-                    ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("Cursorwidth", new GallaNor.JalroTec("1"));
+                    ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("Cursorwidth", new CalneZa.JalroTec("1"));
                     cursorWidth3Menu.Checked = false;
                     cursorWidth5Menu.Checked = false;
                     cursorWidth1Menu.Checked = true;
@@ -706,7 +706,7 @@ namespace WelneRex
                     break;
                 default:
                     // Imposta la larghezza di default, una linea sottile
-                    ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventLineWidth", new GallaNor.JalroTec("1"));
+                    ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventLineWidth", new CalneZa.JalroTec("1"));
                     eventWidth3Menu.Checked = false;
                     eventWidth5Menu.Checked = false;
                     eventWidth1Menu.Checked = true;
@@ -1018,14 +1018,14 @@ namespace WelneRex
         {
             blackBackgroundMenu.Checked = true;
             whiteBackgroundMenu.Checked = false;
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("WhiteBackground", new GallaNor.JalroTec(bool.FalseString));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("WhiteBackground", new CalneZa.JalroTec(bool.FalseString));
             try
             {
                 if (chart != null) chart.SetBackgroundColor();
             }
             catch (Exception e)
             {
-                GallaNor.CommonModuleAC.SuperDebugPrint(e.Message);
+                CalneZa.CommonModuleAC.SuperDebugPrint(e.Message);
             }
         }
         private void WhiteBackgroundMenu_Click(object sender, System.EventArgs e) // Toggle colore di background
@@ -1036,7 +1036,7 @@ namespace WelneRex
         {
             whiteBackgroundMenu.Checked = true;
             blackBackgroundMenu.Checked = false;
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("WhiteBackground", new GallaNor.JalroTec(bool.TrueString));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("WhiteBackground", new CalneZa.JalroTec(bool.TrueString));
             chart.SetBackgroundColor();
         }
 
@@ -1074,7 +1074,7 @@ namespace WelneRex
                 product = ((AssemblyProductAttribute)attributes[0]).Product;
             }
 
-            GallaNor.AboutBox aboutBox = new GallaNor.AboutBox(aboutFile,
+            CalneZa.AboutBox aboutBox = new CalneZa.AboutBox(aboutFile,
                                                                                           appTitle,
                                                                                           version,
                                                                                           company,
@@ -1398,7 +1398,7 @@ namespace WelneRex
             cursor1Menu.Checked = true;
             chart.SetCursorsCount(1);
             offsetBetween2XValuesMenu.Enabled = false;
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("Cursorcount", new GallaNor.JalroTec(1));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("Cursorcount", new CalneZa.JalroTec(1));
         }
         private void Cursor2Menu_Click(object sender, System.EventArgs e)
         {
@@ -1411,7 +1411,7 @@ namespace WelneRex
             cursor2Menu.Checked = true;
             chart.SetCursorsCount(2);
             offsetBetween2XValuesMenu.Enabled = true;
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("Cursorcount", new GallaNor.JalroTec(2));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("Cursorcount", new CalneZa.JalroTec(2));
         }
         private void PrintMenu_Click(object sender, System.EventArgs e)
         {
@@ -1522,12 +1522,12 @@ namespace WelneRex
                         // Normal/Maximized change from the main menu is ignored, so the user's own
                         // size choice here is kept.
                         if ((WindowState == FormWindowState.Minimized
-                             && GallaNor.ProcessAndWindowModule.NumeroInWindowState((short)ProjectLibrary.extern_pending_windowstate_val) != FormWindowState.Minimized)
+                             && CalneZa.ProcessAndWindowModule.NumeroInWindowState((short)ProjectLibrary.extern_pending_windowstate_val) != FormWindowState.Minimized)
                             || (WindowState != FormWindowState.Minimized
-                                && GallaNor.ProcessAndWindowModule.NumeroInWindowState((short)ProjectLibrary.extern_pending_windowstate_val)
+                                && CalneZa.ProcessAndWindowModule.NumeroInWindowState((short)ProjectLibrary.extern_pending_windowstate_val)
                                     == FormWindowState.Minimized))
                         {
-                            WindowState = GallaNor.ProcessAndWindowModule.NumeroInWindowState((short)ProjectLibrary.extern_pending_windowstate_val);
+                            WindowState = CalneZa.ProcessAndWindowModule.NumeroInWindowState((short)ProjectLibrary.extern_pending_windowstate_val);
                         }
                     }
                     catch
@@ -1555,7 +1555,7 @@ namespace WelneRex
                                 OpenMainFile("", true, out _, out openMessage);
                                 chart.SetSplitter();
                                 initialFileOpened = true;
-                                if (GallaNor.ProcessAndWindowModule.MainManuModuleIsNOTRunning())
+                                if (CalneZa.ProcessAndWindowModule.MainManuModuleIsNOTRunning())
                                 {
                                     maximizePending = true;
                                 }
@@ -1578,7 +1578,7 @@ namespace WelneRex
                     try
                     {
                         Screen currentScreen = Screen.FromControl(this);
-                        GallaNor.FormAndControlModule.maximizeForm(currentScreen, this);
+                        CalneZa.FormAndControlModule.maximizeForm(currentScreen, this);
                     }
                     catch
                     {
@@ -1595,11 +1595,11 @@ namespace WelneRex
         {
             try
             {
-                IntPtr mainMenuHandle = GallaNor.ProcessAndWindowModule.GetWindowHandleFromWindowName(null,
+                IntPtr mainMenuHandle = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(null,
                                                                                                                 "ELVENO_ECTDN_MAINMENU_MSG_MANAGER");
                 if (mainMenuHandle.ToInt32() != 0)
                 {
-                    GallaNor.MessageModule.SuperSendMessage(mainMenuHandle, GallaNor.CommonModuleAC.WM_ECTDN_NOTIFY, 7, value);
+                    CalneZa.MessageModule.SuperSendMessage(mainMenuHandle, CalneZa.CommonModuleAC.WM_ECTDN_NOTIFY, 7, value);
                 }
             }
             catch
@@ -1637,7 +1637,7 @@ namespace WelneRex
             cursorWidth5Menu.Checked = false;
             cursorWidth1Menu.Checked = true;
             cursorWidth = 1;
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("Cursorwidth", new GallaNor.JalroTec(cursorWidth));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("Cursorwidth", new CalneZa.JalroTec(cursorWidth));
             // Applica larghezza ai cursori correnti
             chart.RigeneraCursori(cursorWidth);
         }
@@ -1647,7 +1647,7 @@ namespace WelneRex
             cursorWidth1Menu.Checked = false;
             cursorWidth3Menu.Checked = true;
             cursorWidth = 3;
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("Cursorwidth", new GallaNor.JalroTec(cursorWidth));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("Cursorwidth", new CalneZa.JalroTec(cursorWidth));
             // Applica larghezza ai cursori correnti
             chart.RigeneraCursori(cursorWidth);
         }
@@ -1657,7 +1657,7 @@ namespace WelneRex
             cursorWidth3Menu.Checked = false;
             cursorWidth5Menu.Checked = true;
             cursorWidth = 5;
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("Cursorwidth", new GallaNor.JalroTec(cursorWidth));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("Cursorwidth", new CalneZa.JalroTec(cursorWidth));
             // Applica larghezza ai cursori correnti
             chart.RigeneraCursori(cursorWidth);
         }
@@ -1674,14 +1674,14 @@ namespace WelneRex
             {
                 chartToolTips = true;
                 ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("ChartToolTip",
-                                                                                                        new GallaNor.JalroTec(
+                                                                                                        new CalneZa.JalroTec(
                                                                                                             bool.TrueString));
             }
             else
             {
                 chartToolTips = false;
                 ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("ChartToolTip",
-                                                                                                        new GallaNor.JalroTec(
+                                                                                                        new CalneZa.JalroTec(
                                                                                                             bool.FalseString));
             }
             chart.SetToolTips(chartToolTips);
@@ -1767,9 +1767,9 @@ namespace WelneRex
         {
             currentValuesOnChartBackground = !currentValuesOnChartBackground;
             if (currentValuesOnChartBackground)
-                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CurrentValuesOnChartBackground", new GallaNor.JalroTec(bool.TrueString));
+                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CurrentValuesOnChartBackground", new CalneZa.JalroTec(bool.TrueString));
             else
-                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CurrentValuesOnChartBackground", new GallaNor.JalroTec(bool.FalseString));
+                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CurrentValuesOnChartBackground", new CalneZa.JalroTec(bool.FalseString));
 
             chart.SetCurrentValuesOnChartBackground(currentValuesOnChartBackground);
         }
@@ -1777,9 +1777,9 @@ namespace WelneRex
         {
             currentValuesOnBalloon = !currentValuesOnBalloon;
             if (currentValuesOnBalloon)
-                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CurrentValuesOnBalloon", new GallaNor.JalroTec(bool.TrueString));
+                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CurrentValuesOnBalloon", new CalneZa.JalroTec(bool.TrueString));
             else
-                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CurrentValuesOnBalloon", new GallaNor.JalroTec(bool.FalseString));
+                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CurrentValuesOnBalloon", new CalneZa.JalroTec(bool.FalseString));
 
             chart.SetCurrentValuesOnBalloon(currentValuesOnBalloon);
         }
@@ -1793,7 +1793,7 @@ namespace WelneRex
             eventDashDotLineMenu.Checked = false;
             eventDotLineMenu.Checked = false;
             eventSmallDotLineMenu.Checked = false;
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventLinePattern", new GallaNor.JalroTec("Solid"));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventLinePattern", new CalneZa.JalroTec("Solid"));
             chart.EventLinePattern = LinePattern.Solid;
             chart.RegenEvents();
         }
@@ -1803,7 +1803,7 @@ namespace WelneRex
             eventDashDotLineMenu.Checked = false;
             eventDotLineMenu.Checked = false;
             eventSmallDotLineMenu.Checked = false;
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventLinePattern", new GallaNor.JalroTec("Dash"));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventLinePattern", new CalneZa.JalroTec("Dash"));
             chart.EventLinePattern = LinePattern.Dash;
             chart.RegenEvents();
         }
@@ -1813,7 +1813,7 @@ namespace WelneRex
             eventDashLineMenu.Checked = false;
             eventDotLineMenu.Checked = false;
             eventSmallDotLineMenu.Checked = false;
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventLinePattern", new GallaNor.JalroTec("DashDot"));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventLinePattern", new CalneZa.JalroTec("DashDot"));
             chart.EventLinePattern = LinePattern.DashDot;
             chart.RegenEvents();
         }
@@ -1823,7 +1823,7 @@ namespace WelneRex
             eventDashLineMenu.Checked = false;
             eventDashDotLineMenu.Checked = false;
             eventSmallDotLineMenu.Checked = false;
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventLinePattern", new GallaNor.JalroTec("Dot"));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventLinePattern", new CalneZa.JalroTec("Dot"));
             chart.EventLinePattern = LinePattern.Dot;
             chart.RegenEvents();
         }
@@ -1834,7 +1834,7 @@ namespace WelneRex
             eventDashLineMenu.Checked = false;
             eventDashDotLineMenu.Checked = false;
             eventDotLineMenu.Checked = false;
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventLinePattern", new GallaNor.JalroTec("SmallDot"));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventLinePattern", new CalneZa.JalroTec("SmallDot"));
             chart.EventLinePattern = LinePattern.SmallDot;
             chart.RegenEvents();
         }
@@ -1848,7 +1848,7 @@ namespace WelneRex
             eventLineWidth = 1;
             eventWidth3Menu.Checked = false;
             eventWidth5Menu.Checked = false;
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventLineWidth", new GallaNor.JalroTec(eventLineWidth.ToString()));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventLineWidth", new CalneZa.JalroTec(eventLineWidth.ToString()));
             chart.eventLineWidth = eventLineWidth;
             chart.RegenEvents();
         }
@@ -1857,7 +1857,7 @@ namespace WelneRex
             eventWidth1Menu.Checked = false;
             eventLineWidth = 3;
             eventWidth5Menu.Checked = false;
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventLineWidth", new GallaNor.JalroTec(eventLineWidth.ToString()));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventLineWidth", new CalneZa.JalroTec(eventLineWidth.ToString()));
             chart.eventLineWidth = eventLineWidth;
             chart.RegenEvents();
         }
@@ -1866,7 +1866,7 @@ namespace WelneRex
             eventWidth1Menu.Checked = false;
             eventWidth3Menu.Checked = false;
             eventLineWidth = 5;
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventLineWidth", new GallaNor.JalroTec(eventLineWidth.ToString()));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventLineWidth", new CalneZa.JalroTec(eventLineWidth.ToString()));
             chart.eventLineWidth = eventLineWidth;
             chart.RegenEvents();
         }
@@ -1879,7 +1879,7 @@ namespace WelneRex
             else
                 settingValue = bool.FalseString;
 
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventOffsetOnAnnotation", new GallaNor.JalroTec(settingValue));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventOffsetOnAnnotation", new CalneZa.JalroTec(settingValue));
             chart.EventOffsetOnAnnotation = eventOffsetOnAnnotation;
             chart.RegenEvents();
         }
@@ -1893,7 +1893,7 @@ namespace WelneRex
             else
                 settingValue = bool.FalseString;
 
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventIndexOnAnnotation", new GallaNor.JalroTec(settingValue));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventIndexOnAnnotation", new CalneZa.JalroTec(settingValue));
             chart.EventIndexOnAnnotation = eventIndexOnAnnotation;
             chart.RegenEvents();
         }
@@ -1910,7 +1910,7 @@ namespace WelneRex
             colorDialog.ShowDialog(AppGlobals.MainForm);
             eventLineColor = colorDialog.Color;
             string oleColor = ColorTranslator.ToOle(eventLineColor).ToString();
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventLineColor", new GallaNor.JalroTec(oleColor));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("EventLineColor", new CalneZa.JalroTec(oleColor));
             chart.EventLineColor = eventLineColor;
             chart.RegenEvents();
         }
@@ -1938,9 +1938,9 @@ namespace WelneRex
         {
             autoSplitPosition = !autoSplitPosition;
             if (autoSplitPosition)
-                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("AutoSplitPosition", new GallaNor.JalroTec(bool.TrueString));
+                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("AutoSplitPosition", new CalneZa.JalroTec(bool.TrueString));
             else
-                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("AutoSplitPosition", new GallaNor.JalroTec(bool.FalseString));
+                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("AutoSplitPosition", new CalneZa.JalroTec(bool.FalseString));
 
             chart.SetAutoSplitPosition(autoSplitPosition);
         }
@@ -1948,9 +1948,9 @@ namespace WelneRex
         {
             applySavedChannelProperties = !applySavedChannelProperties;
             if (applySavedChannelProperties)
-                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("ApplySavedChannelProperties", new GallaNor.JalroTec(bool.TrueString));
+                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("ApplySavedChannelProperties", new CalneZa.JalroTec(bool.TrueString));
             else
-                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("ApplySavedChannelProperties", new GallaNor.JalroTec(bool.FalseString));
+                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("ApplySavedChannelProperties", new CalneZa.JalroTec(bool.FalseString));
 
             chart.SetApplySavedChannelProperties(applySavedChannelProperties);
         }
@@ -1964,11 +1964,11 @@ namespace WelneRex
             deleteDuplicateChannels = !deleteDuplicateChannels;
             if (deleteDuplicateChannels)
                 ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("AutomaticallyDeleteDuplicateChannels",
-                                                                                                        new GallaNor.JalroTec(
+                                                                                                        new CalneZa.JalroTec(
                                                                                                             bool.TrueString));
             else
                 ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("AutomaticallyDeleteDuplicateChannels",
-                                                                                                        new GallaNor.JalroTec(
+                                                                                                        new CalneZa.JalroTec(
                                                                                                             bool.FalseString));
 
             deleteDuplicateChannelsMenu.Checked = deleteDuplicateChannels;
@@ -1978,11 +1978,11 @@ namespace WelneRex
             askShowDuplicateChannels = !askShowDuplicateChannels;
             if (askShowDuplicateChannels)
                 ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("AskTheUserWhetherToShowDuplicateChannels",
-                                                                                                        new GallaNor.JalroTec(
+                                                                                                        new CalneZa.JalroTec(
                                                                                                             bool.TrueString));
             else
                 ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("AskTheUserWhetherToShowDuplicateChannels",
-                                                                                                        new GallaNor.JalroTec(
+                                                                                                        new CalneZa.JalroTec(
                                                                                                             bool.FalseString));
 
             askShowDuplicateChannelsMenu.Checked = askShowDuplicateChannels;
@@ -1995,7 +1995,7 @@ namespace WelneRex
         {
             fileBasedLayoutListMenu.Checked = true;
             commonLayoutListMenu.Checked = false;
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CommonLayout", new GallaNor.JalroTec(bool.FalseString));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CommonLayout", new CalneZa.JalroTec(bool.FalseString));
         }
 
         private void CommonLayoutListMenu_Click(object sender, System.EventArgs e)
@@ -2006,7 +2006,7 @@ namespace WelneRex
         {
             fileBasedLayoutListMenu.Checked = false;
             commonLayoutListMenu.Checked = true;
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CommonLayout", new GallaNor.JalroTec(bool.TrueString));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CommonLayout", new CalneZa.JalroTec(bool.TrueString));
         }
 
         private void ShowXAxisGridLinesMenu_Click(object sender, System.EventArgs e)
@@ -2018,7 +2018,7 @@ namespace WelneRex
             else
                 settingValue = bool.FalseString;
 
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("ShowXAxisGridLines", new GallaNor.JalroTec(settingValue));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("ShowXAxisGridLines", new CalneZa.JalroTec(settingValue));
             chart.ShowXAxisGridLines = showXAxisGridLines;
             chart.RegenXAxisGridLines();
         }
@@ -2031,7 +2031,7 @@ namespace WelneRex
             else
                 settingValue = bool.FalseString;
 
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("ShowYAxesGridLines", new GallaNor.JalroTec(settingValue));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("ShowYAxesGridLines", new CalneZa.JalroTec(settingValue));
             chart.ShowYAxesGridLines = showYAxesGridLines;
             chart.RegenYAxesGridLines();
         }
@@ -2044,7 +2044,7 @@ namespace WelneRex
             colorDialog.ShowDialog(AppGlobals.MainForm);
             axisGridLineColor = colorDialog.Color;
             string oleColor = ColorTranslator.ToOle(axisGridLineColor).ToString();
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("AxisGridLineColor", new GallaNor.JalroTec(oleColor));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("AxisGridLineColor", new CalneZa.JalroTec(oleColor));
             chart.AxisGridLineColor = axisGridLineColor;
             chart.RegenXAxisGridLines();
             chart.RegenYAxesGridLines();
@@ -2067,12 +2067,12 @@ namespace WelneRex
         {
             if (dateAxisMenu.Checked)
             {
-                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("DateAxis", new GallaNor.JalroTec(bool.TrueString));
+                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("DateAxis", new CalneZa.JalroTec(bool.TrueString));
                 chart.OffsetTimeFromSecondsToDateForAllParts();
             }
             else
             {
-                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("DateAxis", new GallaNor.JalroTec(bool.FalseString));
+                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("DateAxis", new CalneZa.JalroTec(bool.FalseString));
                 chart.OffsetTimeFromDateToSecondsForAllParts();
             }
         }
@@ -2085,9 +2085,9 @@ namespace WelneRex
         {
             showMarkerBands = bandsVisibilityMenu.Checked;
             if (showMarkerBands)
-                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("ShowMarkerBands", new GallaNor.JalroTec(bool.TrueString));
+                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("ShowMarkerBands", new CalneZa.JalroTec(bool.TrueString));
             else
-                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("ShowMarkerBands", new GallaNor.JalroTec(bool.FalseString));
+                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("ShowMarkerBands", new CalneZa.JalroTec(bool.FalseString));
 
             chart.ShowMarkerBands = showMarkerBands;
         }
@@ -2101,7 +2101,7 @@ namespace WelneRex
             balancedMdfParser = true;
             fastestParserMenu.Checked = true;
             compatibleParserMenu.Checked = false;
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("BalancedMDFParser", new GallaNor.JalroTec(bool.TrueString));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("BalancedMDFParser", new CalneZa.JalroTec(bool.TrueString));
         }
         private void CompatibleParserMenu_Click(object sender, System.EventArgs e)
         {
@@ -2112,7 +2112,7 @@ namespace WelneRex
             balancedMdfParser = false;
             fastestParserMenu.Checked = false;
             compatibleParserMenu.Checked = true;
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("BalancedMDFParser", new GallaNor.JalroTec(bool.FalseString));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("BalancedMDFParser", new CalneZa.JalroTec(bool.FalseString));
         }
         protected override void WndProc(ref Message m)
         {
@@ -2141,7 +2141,7 @@ namespace WelneRex
                 }
                 catch (Exception EX)
                 {
-                    GallaNor.MessageModule.SendDebugMessage(7, "Error while trying to get window state value : " + EX.Message + " " + m.WParam);
+                    CalneZa.MessageModule.SendDebugMessage(7, "Error while trying to get window state value : " + EX.Message + " " + m.WParam);
                 }
             }
             else if (m.Msg == StaticWindowsMessageClass.WM_ECTDN_CEILING())
@@ -2153,7 +2153,7 @@ namespace WelneRex
                 }
                 catch (Exception EX)
                 {
-                    GallaNor.MessageModule.SendDebugMessage(7, "Error while trying to get ceiling value : " + EX.Message + " " + m.WParam);
+                    CalneZa.MessageModule.SendDebugMessage(7, "Error while trying to get ceiling value : " + EX.Message + " " + m.WParam);
                 }
             }
             else if (m.Msg == StaticWindowsMessageClass.WM_ECTDN_ALIGN_TOP())
@@ -2165,7 +2165,7 @@ namespace WelneRex
                 }
                 catch (Exception EX)
                 {
-                    GallaNor.MessageModule.SendDebugMessage(7, "Error while trying to get top value : " + EX.Message + " " + m.WParam);
+                    CalneZa.MessageModule.SendDebugMessage(7, "Error while trying to get top value : " + EX.Message + " " + m.WParam);
                 }
             }
             else if (m.Msg == StaticWindowsMessageClass.WM_ECTDN_ALIGN_LEFT())
@@ -2177,7 +2177,7 @@ namespace WelneRex
                 }
                 catch (Exception EX)
                 {
-                    GallaNor.MessageModule.SendDebugMessage(7, "Error while trying to get left value : " + EX.Message + " " + m.WParam);
+                    CalneZa.MessageModule.SendDebugMessage(7, "Error while trying to get left value : " + EX.Message + " " + m.WParam);
                 }
             }
             else if (m.Msg == StaticWindowsMessageClass.WM_ECTDN_ALIGN_HEIGHT())
@@ -2189,7 +2189,7 @@ namespace WelneRex
                 }
                 catch (Exception EX)
                 {
-                    GallaNor.MessageModule.SendDebugMessage(7, "Error while trying to get height value : " + EX.Message + " " + m.WParam);
+                    CalneZa.MessageModule.SendDebugMessage(7, "Error while trying to get height value : " + EX.Message + " " + m.WParam);
                 }
             }
             else if (m.Msg == StaticWindowsMessageClass.WM_ECTDN_ALIGN_WIDTH())
@@ -2201,7 +2201,7 @@ namespace WelneRex
                 }
                 catch (Exception EX)
                 {
-                    GallaNor.MessageModule.SendDebugMessage(7, "Error while trying to get width value : " + EX.Message + " " + m.WParam);
+                    CalneZa.MessageModule.SendDebugMessage(7, "Error while trying to get width value : " + EX.Message + " " + m.WParam);
                 }
             }
             // Every message, including the custom ones, still goes to the base handler, so normal
@@ -2213,19 +2213,19 @@ namespace WelneRex
             csvHeaderFieldName = "DisplayName";
             csvHeaderFactoryNameMenu.Checked = false;
             csvHeaderDisplayNameMenu.Checked = true;
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CSVHeaderFieldName", new GallaNor.JalroTec(csvHeaderFieldName));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CSVHeaderFieldName", new CalneZa.JalroTec(csvHeaderFieldName));
         }
         private void CsvHeaderFactoryNameMenu_Click(object sender, System.EventArgs e)
         {
             csvHeaderFieldName = "FactoryName";
             csvHeaderDisplayNameMenu.Checked = false;
             csvHeaderFactoryNameMenu.Checked = true;
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CSVHeaderFieldName", new GallaNor.JalroTec(csvHeaderFieldName));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CSVHeaderFieldName", new CalneZa.JalroTec(csvHeaderFieldName));
         }
         private void CsvExtendedPropertiesMenu_Click(object sender, System.EventArgs e)
         {
             csvExtendedChannelProperties = !csvExtendedChannelProperties;
-            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CSVExtendedChannelProperties", new GallaNor.JalroTec(csvExtendedChannelProperties));
+            ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CSVExtendedChannelProperties", new CalneZa.JalroTec(csvExtendedChannelProperties));
             csvExtendedPropertiesMenu.Checked = csvExtendedChannelProperties;
         }
 
@@ -2242,7 +2242,7 @@ namespace WelneRex
                 fontSize80Menu.Checked = false;
                 fontSize70Menu.Checked = false;
                 currentValuesFontSizePercentage = 100;
-                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CurrentValuesFontSizePercentage", new GallaNor.JalroTec(currentValuesFontSizePercentage));
+                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CurrentValuesFontSizePercentage", new CalneZa.JalroTec(currentValuesFontSizePercentage));
                 chart.SetCurrentValuesFontSizePercentage(currentValuesFontSizePercentage);
             }
         }
@@ -2254,7 +2254,7 @@ namespace WelneRex
                 fontSize80Menu.Checked = false;
                 fontSize70Menu.Checked = false;
                 currentValuesFontSizePercentage = 90;
-                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CurrentValuesFontSizePercentage", new GallaNor.JalroTec(currentValuesFontSizePercentage));
+                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CurrentValuesFontSizePercentage", new CalneZa.JalroTec(currentValuesFontSizePercentage));
                 chart.SetCurrentValuesFontSizePercentage(currentValuesFontSizePercentage);
             }
         }
@@ -2266,7 +2266,7 @@ namespace WelneRex
                 fontSize100Menu.Checked = false;
                 fontSize70Menu.Checked = false;
                 currentValuesFontSizePercentage = 80;
-                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CurrentValuesFontSizePercentage", new GallaNor.JalroTec(currentValuesFontSizePercentage));
+                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CurrentValuesFontSizePercentage", new CalneZa.JalroTec(currentValuesFontSizePercentage));
                 chart.SetCurrentValuesFontSizePercentage(currentValuesFontSizePercentage);
             }
         }
@@ -2278,7 +2278,7 @@ namespace WelneRex
                 fontSize80Menu.Checked = false;
                 fontSize100Menu.Checked = false;
                 currentValuesFontSizePercentage = 70;
-                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CurrentValuesFontSizePercentage", new GallaNor.JalroTec(currentValuesFontSizePercentage));
+                ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CurrentValuesFontSizePercentage", new CalneZa.JalroTec(currentValuesFontSizePercentage));
                 chart.SetCurrentValuesFontSizePercentage(currentValuesFontSizePercentage);
             }
         }

@@ -7,7 +7,7 @@ Module DeviceStateStore
     Public SelectedDeviceName As String
 
     '设备地址 设备信息
-    Public DeviceMapsByName As Dictionary(Of String, GallaNor.DeviceMapClass)
+    Public DeviceMapsByName As Dictionary(Of String, CalneZa.DeviceMapClass)
 
     Public DeviceXmlData As DorroLio.XMLClass
 

@@ -9,9 +9,9 @@ Imports System.Windows.Forms
 Imports System.Threading
 Imports System.Collections.Generic
 Imports DorroLio
-Imports GallaNor
+Imports CalneZa
 Imports RemoteDeviceManagementInterface
-Imports GallaNor.CommonModuleAC
+Imports CalneZa.CommonModuleAC
 Imports System.Runtime.CompilerServices
 Imports System.Security.Cryptography
 Imports SharedStorage

@@ -1,4 +1,4 @@
-Imports GallaNor.CommonModuleAC
+Imports CalneZa.CommonModuleAC
 
 Namespace SharedStorage
     Module SharedState
@@ -6,7 +6,7 @@ Namespace SharedStorage
         ''' <summary>
         ''' Keyed by device name. Spok accessors add an entry the first time a name is seen.
         ''' </summary>
-        Public DeviceMaps As Dictionary(Of String, GallaNor.DeviceMapClass)
+        Public DeviceMaps As Dictionary(Of String, CalneZa.DeviceMapClass)
         Public XmlAccess As DorroLio.XMLClass
     End Module
 

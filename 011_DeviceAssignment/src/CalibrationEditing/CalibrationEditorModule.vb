@@ -1,8 +1,9 @@
 Option Explicit On
 
 Imports TalvaLor
-Imports GallaNor
-Imports GallaNor.EvneZa
+Imports CalneZa
+Imports EvneZa = CalneZa.EvneZa
+Imports CalneZa.EvneZa
 Imports EctMain
 
 Namespace CalibrationEditing

@@ -3,7 +3,7 @@ Option Explicit On
 Imports RemoteDeviceManagementInterface
 Imports DevComponents.DotNetBar.Controls
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
 
 
 Namespace DeviceAssignment

@@ -1,8 +1,8 @@
 Imports System.IO
 Imports System.Xml
-Imports GallaNor.EvneZa
-Imports GallaNor.FileModule
-Imports GallaNor.StringModule
+Imports CalneZa.EvneZa
+Imports CalneZa.FileModule
+Imports CalneZa.StringModule
 Imports DorroLio
 Imports DorroLio.EFIDbModule
 Imports TalvaLor
@@ -138,7 +138,7 @@ Friend Class AssignDeviceForm
             Else
 
                 If CStr(MappaDevice.Rows.Item(i).Cells(1).Value) <> CStr(MappaDevice.Rows.Item(i).Cells(0).Value) Then
-                    MappaDevice.Rows.Item(i).HeaderCell.Style.BackColor = GallaNor.FormAndControlModule.GetNETColorFromInt(RGB(200, 200, 200))
+                    MappaDevice.Rows.Item(i).HeaderCell.Style.BackColor = CalneZa.FormAndControlModule.GetNETColorFromInt(RGB(200, 200, 200))
                 Else
                     MappaDevice.Rows.Item(i).HeaderCell.Style.BackColor = MappaDevice.BackColor
                 End If

@@ -16,68 +16,68 @@ Namespace ECTMainMenu
 
         Protected Overrides Sub WndProc(ByRef m As Message)
 
-            Dim prog_dic As GallaNor.EvneZa.ModifiedByteInfo
+            Dim prog_dic As CalneZa.EvneZa.ModifiedByteInfo
 
             Select Case m.Msg
                 Case &H10 'WM_CLOSE
                     MainMenuStartup.IsTimedOut = True
                 Case &H7E 'WM_DISPLAYCHANGE
                     WindowNotifier.IsBusy = True
-                Case GallaNor.CommonModuleAC.WM_ECTDN_WORKSPACE_SAVED
+                Case CalneZa.CommonModuleAC.WM_ECTDN_WORKSPACE_SAVED
                     Select Case m.WParam.ToInt32
-                        Case GallaNor.MessageModule.Message_Group.MSGGRP_CALIB_EDITOR
+                        Case CalneZa.MessageModule.Message_Group.MSGGRP_CALIB_EDITOR
                             WindowNotifier.IsInitialized = True
                         Case Else
                             'not my message?
                     End Select
-                Case GallaNor.CommonModuleAC.WM_ECTDN_NOTIFY_REQUEST
+                Case CalneZa.CommonModuleAC.WM_ECTDN_NOTIFY_REQUEST
                     Dim x As IntPtr
                     Select Case m.WParam.ToInt32
-                        Case GallaNor.MessageModule.Message_Group.MSGGRP_CALIB_EDITOR
+                        Case CalneZa.MessageModule.Message_Group.MSGGRP_CALIB_EDITOR
                             'send a ECTN_NOTIFY to calibration editor
-                            x = GallaNor.ProcessAndWindowModule.GetWindowHandleFromWindowName(, "ELVENO_ECTDN_CALIBRATION_MSG_MANAGER")
+                            x = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(, "ELVENO_ECTDN_CALIBRATION_MSG_MANAGER")
                             If x.ToInt32 <> 0 Then
-                                Call GallaNor.MessageModule.SuperSendMessage(x, GallaNor.CommonModuleAC.WM_ECTDN_NOTIFY, GallaNor.MessageModule.Message_Group.MSGGRP_ECTMAINMENU, GallaNor.MessageModule.Message_Group.MSGGRP_ECTMAINMENU)
+                                Call CalneZa.MessageModule.SuperSendMessage(x, CalneZa.CommonModuleAC.WM_ECTDN_NOTIFY, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU)
                             End If
-                        Case GallaNor.MessageModule.Message_Group.MSGGRP_DISPLAY 'displays
-                            x = GallaNor.ProcessAndWindowModule.GetWindowHandleFromWindowName(, "ELVENO_ECTDN_DISPLAY_MSG_MANAGER")
+                        Case CalneZa.MessageModule.Message_Group.MSGGRP_DISPLAY 'displays
+                            x = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(, "ELVENO_ECTDN_DISPLAY_MSG_MANAGER")
                             If x.ToInt32 <> 0 Then
-                                Call GallaNor.MessageModule.SuperSendMessage(x, GallaNor.CommonModuleAC.WM_ECTDN_NOTIFY, GallaNor.MessageModule.Message_Group.MSGGRP_ECTMAINMENU, GallaNor.MessageModule.Message_Group.MSGGRP_ECTMAINMENU)
+                                Call CalneZa.MessageModule.SuperSendMessage(x, CalneZa.CommonModuleAC.WM_ECTDN_NOTIFY, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU)
                             End If
-                        Case GallaNor.MessageModule.Message_Group.MSGGRP_ASAP
-                            x = GallaNor.ProcessAndWindowModule.GetWindowHandleFromWindowName(, "ELVENO_ECTDN_ASAP3_MSG_MANAGER")
+                        Case CalneZa.MessageModule.Message_Group.MSGGRP_ASAP
+                            x = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(, "ELVENO_ECTDN_ASAP3_MSG_MANAGER")
                             If x.ToInt32 <> 0 Then
-                                Call GallaNor.MessageModule.SuperSendMessage(x, GallaNor.CommonModuleAC.WM_ECTDN_NOTIFY, GallaNor.MessageModule.Message_Group.MSGGRP_ECTMAINMENU, GallaNor.MessageModule.Message_Group.MSGGRP_ECTMAINMENU)
+                                Call CalneZa.MessageModule.SuperSendMessage(x, CalneZa.CommonModuleAC.WM_ECTDN_NOTIFY, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU)
                             End If
-                        Case GallaNor.MessageModule.Message_Group.MSGGRP_DEVEDIT
-                            x = GallaNor.ProcessAndWindowModule.GetWindowHandleFromWindowName(, "ELVENO_ECTDN_DEVICEEDITOR_MSG_MANAGER")
+                        Case CalneZa.MessageModule.Message_Group.MSGGRP_DEVEDIT
+                            x = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(, "ELVENO_ECTDN_DEVICEEDITOR_MSG_MANAGER")
                             If x.ToInt32 <> 0 Then
-                                Call GallaNor.MessageModule.SuperSendMessage(x, GallaNor.CommonModuleAC.WM_ECTDN_NOTIFY, GallaNor.MessageModule.Message_Group.MSGGRP_ECTMAINMENU, GallaNor.MessageModule.Message_Group.MSGGRP_ECTMAINMENU)
+                                Call CalneZa.MessageModule.SuperSendMessage(x, CalneZa.CommonModuleAC.WM_ECTDN_NOTIFY, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU)
                             End If
-                        Case GallaNor.MessageModule.Message_Group.MSGGRP_PROGRAMMER
-                            x = GallaNor.ProcessAndWindowModule.GetWindowHandleFromWindowName(, "ELVENO_ECTDN_PROGRAMMER_MSG_MANAGER")
+                        Case CalneZa.MessageModule.Message_Group.MSGGRP_PROGRAMMER
+                            x = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(, "ELVENO_ECTDN_PROGRAMMER_MSG_MANAGER")
                             If x.ToInt32 <> 0 Then
-                                Call GallaNor.MessageModule.SuperSendMessage(x, GallaNor.CommonModuleAC.WM_ECTDN_NOTIFY, GallaNor.MessageModule.Message_Group.MSGGRP_ECTMAINMENU, GallaNor.MessageModule.Message_Group.MSGGRP_ECTMAINMENU)
+                                Call CalneZa.MessageModule.SuperSendMessage(x, CalneZa.CommonModuleAC.WM_ECTDN_NOTIFY, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU)
                             End If
-                        Case GallaNor.MessageModule.Message_Group.MSGGRP_ECT
-                            x = GallaNor.ProcessAndWindowModule.FindProcessByStringBeginOfMainwindow("ECT Charting Tool")
+                        Case CalneZa.MessageModule.Message_Group.MSGGRP_ECT
+                            x = CalneZa.ProcessAndWindowModule.FindProcessByStringBeginOfMainwindow("ECT Charting Tool")
                             If x.ToInt32 <> 0 Then
-                                Call GallaNor.MessageModule.SuperSendMessage(x, GallaNor.CommonModuleAC.WM_ECTDN_NOTIFY, GallaNor.MessageModule.Message_Group.MSGGRP_ECTMAINMENU, GallaNor.MessageModule.Message_Group.MSGGRP_ECTMAINMENU)
+                                Call CalneZa.MessageModule.SuperSendMessage(x, CalneZa.CommonModuleAC.WM_ECTDN_NOTIFY, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU)
                             End If
-                        Case GallaNor.MessageModule.Message_Group.MSGGRP_OSCILLOSCOPE
-                            x = GallaNor.ProcessAndWindowModule.FindProcessByStringBeginOfMainwindow("ECT Oscilloscope")
+                        Case CalneZa.MessageModule.Message_Group.MSGGRP_OSCILLOSCOPE
+                            x = CalneZa.ProcessAndWindowModule.FindProcessByStringBeginOfMainwindow("ECT Oscilloscope")
                             If x.ToInt32 <> 0 Then
-                                Call GallaNor.MessageModule.SuperSendMessage(x, GallaNor.CommonModuleAC.WM_ECTDN_NOTIFY, GallaNor.MessageModule.Message_Group.MSGGRP_ECTMAINMENU, GallaNor.MessageModule.Message_Group.MSGGRP_ECTMAINMENU)
+                                Call CalneZa.MessageModule.SuperSendMessage(x, CalneZa.CommonModuleAC.WM_ECTDN_NOTIFY, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU)
                             End If
 
                     End Select
 
-                Case GallaNor.CommonModuleAC.WM_ECTDN_NOTIFY
+                Case CalneZa.CommonModuleAC.WM_ECTDN_NOTIFY
                     Select Case m.WParam.ToInt32
-                        Case GallaNor.MessageModule.Message_Group.MSGGRP_ECTMAINMENU
+                        Case CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU
                             'regular message
 
-                        Case GallaNor.MessageModule.Message_Group.MSGGRP_CALIB_EDITOR
+                        Case CalneZa.MessageModule.Message_Group.MSGGRP_CALIB_EDITOR
                             'Msg calibration editor
                             MainMenuStartup.IsSampling = False
                             If m.LParam.ToInt32 = 1 Then
@@ -88,7 +88,7 @@ Namespace ECTMainMenu
                                 MainMenuStartup.IsToolExited = True
                             End If
 
-                        Case GallaNor.MessageModule.Message_Group.MSGGRP_DISPLAY
+                        Case CalneZa.MessageModule.Message_Group.MSGGRP_DISPLAY
                             'Msg displays
                             MainMenuStartup.IsExtendedLogging = False
                             If m.LParam.ToInt32 = 1 Then
@@ -99,7 +99,7 @@ Namespace ECTMainMenu
                                 MainMenuStartup.IsToolExited = True
                             End If
 
-                        Case GallaNor.MessageModule.Message_Group.MSGGRP_ASAP
+                        Case CalneZa.MessageModule.Message_Group.MSGGRP_ASAP
                             'Msg ASAP3
                             MainMenuStartup.IsCalibrated = False
                             If m.LParam.ToInt32 = 1 Then
@@ -110,7 +110,7 @@ Namespace ECTMainMenu
                                 MainMenuStartup.IsToolExited = True
                             End If
 
-                        Case GallaNor.MessageModule.Message_Group.MSGGRP_PROGRAMMER
+                        Case CalneZa.MessageModule.Message_Group.MSGGRP_PROGRAMMER
                             'Msg Flashreader
                             MainMenuStartup.IsLimitEnabled = False
                             If m.LParam.ToInt32 = 1 Then
@@ -121,11 +121,11 @@ Namespace ECTMainMenu
                                 MainMenuStartup.IsToolExited = True
                             End If
 
-                        Case GallaNor.MessageModule.Message_Group.MSGGRP_ECT
+                        Case CalneZa.MessageModule.Message_Group.MSGGRP_ECT
                             'Msg ChartingTool
                             MainMenuStartup.IsZoomed = False
                             If m.LParam.ToInt32 = 1 Then
-                                GallaNor.MessageModule.SendDebugMessage(Enm_DebugSource.MainmenuClassModule, "ChartingTool notifies it is running")
+                                CalneZa.MessageModule.SendDebugMessage(Enm_DebugSource.MainmenuClassModule, "ChartingTool notifies it is running")
                                 ToolLauncher.SetToolMenuEnabled("WelneRex", False)
                                 MainMenuStartup.IsDirty = True
                             Else
@@ -133,7 +133,7 @@ Namespace ECTMainMenu
                                 MainMenuStartup.IsToolExited = True
                             End If
 
-                        Case GallaNor.MessageModule.Message_Group.MSGGRP_OSCILLOSCOPE
+                        Case CalneZa.MessageModule.Message_Group.MSGGRP_OSCILLOSCOPE
                             'Msg Oscilloscope
                             MainMenuStartup.IsOffsetEnabled = False
                             If m.LParam.ToInt32 = 1 Then
@@ -144,7 +144,7 @@ Namespace ECTMainMenu
                                 MainMenuStartup.IsToolExited = True
                             End If
 
-                        Case GallaNor.MessageModule.Message_Group.MSGGRP_DEVEDIT
+                        Case CalneZa.MessageModule.Message_Group.MSGGRP_DEVEDIT
                             'Msg devedit
                             MainMenuStartup.IsRecording = False
                             If m.LParam.ToInt32 = 1 Then
@@ -165,9 +165,9 @@ Namespace ECTMainMenu
                             'not my message?
 
                     End Select
-                Case GallaNor.CommonModuleAC.WM_ECTDN_DEVICELISTSTATUSCHANGE
+                Case CalneZa.CommonModuleAC.WM_ECTDN_DEVICELISTSTATUSCHANGE
                     Select Case m.WParam.ToInt32
-                        Case GallaNor.MessageModule.Message_Group.MSGGRP_DEVEDIT
+                        Case CalneZa.MessageModule.Message_Group.MSGGRP_DEVEDIT
                             MainMenuStartup.SharedData.LoadDeviceList(My.Forms.MainMenuForm, MainMenuStartup.RemoteDeviceManager, MainMenuStartup.DeviceAlterMode, WindowNotifier.GetMainMenuManagerName(), False, True, MainMenuStartup.DebugLogging)
                             ToolLauncher.RefreshToolMenu("MelriZa")
                             ToolLauncher.RefreshToolMenu("DalmeTra")
@@ -176,24 +176,24 @@ Namespace ECTMainMenu
                             ToolLauncher.RefreshToolMenu("ECTOscilloscope")
                     End Select
 
-                Case GallaNor.CommonModuleAC.WM_ECTDN_NOTIFY_WINDOWSTATE
+                Case CalneZa.CommonModuleAC.WM_ECTDN_NOTIFY_WINDOWSTATE
                     Select Case m.WParam.ToInt32
-                        Case GallaNor.MessageModule.Message_Group.MSGGRP_ECTMAINMENU
+                        Case CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU
                             'regular message
 
-                        Case GallaNor.MessageModule.Message_Group.MSGGRP_CALIB_EDITOR
+                        Case CalneZa.MessageModule.Message_Group.MSGGRP_CALIB_EDITOR
                             'message from CalibEd
                             WindowNotifier.CalibrationEditorWindowState = m.LParam.ToInt32
 
-                        Case GallaNor.MessageModule.Message_Group.MSGGRP_DISPLAY
+                        Case CalneZa.MessageModule.Message_Group.MSGGRP_DISPLAY
                             'message from displays
                             WindowNotifier.RetryCount = m.LParam.ToInt32
 
-                        Case GallaNor.MessageModule.Message_Group.MSGGRP_ASAP
+                        Case CalneZa.MessageModule.Message_Group.MSGGRP_ASAP
                             'message from asap
                             WindowNotifier.ASServiceWindowState = m.LParam.ToInt32
 
-                        Case GallaNor.MessageModule.Message_Group.MSGGRP_PROGRAMMER
+                        Case CalneZa.MessageModule.Message_Group.MSGGRP_PROGRAMMER
                             'message from Flashreader
                             WindowNotifier.TargetProcessId = m.LParam.ToInt32
 
@@ -206,8 +206,8 @@ Namespace ECTMainMenu
                 Case &H4A 'WM_COPYDATA
                     Select Case m.WParam.ToInt32
                         Case 1002, 1003
-                            Dim cds As New GallaNor.MessageModule.COPYDATASTRUCT
-                            cds = CType(PtrToStructure(m.LParam, cds.GetType()), GallaNor.MessageModule.COPYDATASTRUCT)
+                            Dim cds As New CalneZa.MessageModule.COPYDATASTRUCT
+                            cds = CType(PtrToStructure(m.LParam, cds.GetType()), CalneZa.MessageModule.COPYDATASTRUCT)
                             If cds.cbData > 0 Then
                                 Dim bytes(cds.cbData - 1) As Byte
                                 Copy(cds.lpData, bytes, 0, cds.cbData)
@@ -217,8 +217,8 @@ Namespace ECTMainMenu
                                 CalibrationEditorModule.PendingBatches.Add(batch)
                             End If
                         Case 1102, 1103
-                            Dim cds As New GallaNor.MessageModule.COPYDATASTRUCT
-                            cds = CType(PtrToStructure(m.LParam, cds.GetType()), GallaNor.MessageModule.COPYDATASTRUCT)
+                            Dim cds As New CalneZa.MessageModule.COPYDATASTRUCT
+                            cds = CType(PtrToStructure(m.LParam, cds.GetType()), CalneZa.MessageModule.COPYDATASTRUCT)
                             If cds.cbData > 0 Then
                                 Dim batch As New CalibrationEditorModule.PendingWriteBatch
                                 Dim PP2Data(batch.EditData.StructureSize - 1) As Byte
@@ -228,8 +228,8 @@ Namespace ECTMainMenu
                                 CalibrationEditorModule.PendingBatches.Add(batch)
                             End If
                         Case 1152, 1153
-                            Dim cds As New GallaNor.MessageModule.COPYDATASTRUCT
-                            cds = CType(PtrToStructure(m.LParam, cds.GetType()), GallaNor.MessageModule.COPYDATASTRUCT)
+                            Dim cds As New CalneZa.MessageModule.COPYDATASTRUCT
+                            cds = CType(PtrToStructure(m.LParam, cds.GetType()), CalneZa.MessageModule.COPYDATASTRUCT)
                             If cds.cbData > 0 Then
                                 Dim bytes(cds.cbData - 1) As Byte
                                 Copy(cds.lpData, bytes, 0, cds.cbData)
@@ -239,8 +239,8 @@ Namespace ECTMainMenu
                                 CalibrationEditorModule.PendingBatches.Add(batch)
                             End If
                         Case 1202, 1203, 1205
-                            Dim cds As New GallaNor.MessageModule.COPYDATASTRUCT
-                            cds = CType(PtrToStructure(m.LParam, cds.GetType()), GallaNor.MessageModule.COPYDATASTRUCT)
+                            Dim cds As New CalneZa.MessageModule.COPYDATASTRUCT
+                            cds = CType(PtrToStructure(m.LParam, cds.GetType()), CalneZa.MessageModule.COPYDATASTRUCT)
                             If cds.cbData > 0 Then
                                 Dim bytes(cds.cbData - 1) As Byte
                                 Copy(cds.lpData, bytes, 0, cds.cbData)
@@ -250,14 +250,14 @@ Namespace ECTMainMenu
                                 CalibrationEditorModule.PendingBatches.Add(batch)
                             End If
                         Case 1302, 1303
-                            Dim cds As New GallaNor.MessageModule.COPYDATASTRUCT
-                            cds = CType(PtrToStructure(m.LParam, cds.GetType()), GallaNor.MessageModule.COPYDATASTRUCT)
+                            Dim cds As New CalneZa.MessageModule.COPYDATASTRUCT
+                            cds = CType(PtrToStructure(m.LParam, cds.GetType()), CalneZa.MessageModule.COPYDATASTRUCT)
                             If cds.cbData > 0 Then
                                 Dim bytes(cds.cbData - 1) As Byte
                                 Dim data_length As Integer = cds.cbData
                                 Copy(cds.lpData, bytes, 0, data_length)
                                 Dim batch As New CalibrationEditorModule.PendingWriteBatch
-                                Dim tmp_dic As GallaNor.EvneZa.ModifiedByteInfo() = New GallaNor.EvneZa.ModifiedByteInfo() {}
+                                Dim tmp_dic As CalneZa.EvneZa.ModifiedByteInfo() = New CalneZa.EvneZa.ModifiedByteInfo() {}
                                 Dim tmp_bytes As Byte() = {}
                                 Dim tail_length As Integer = data_length - batch.EditData.StructureSize
                                 If tail_length > 0 Then ReDim tmp_bytes(tail_length - 1)
@@ -280,7 +280,7 @@ Namespace ECTMainMenu
                                     If tail_length > 0 Then batch.SetChanges(tmp_dic)
                                     CalibrationEditorModule.PendingBatches.Add(batch)
                                 Else
-                                    GallaNor.CommonModuleAC.SuperDebugPrint("???????")
+                                    CalneZa.CommonModuleAC.SuperDebugPrint("???????")
                                 End If
                             End If
                     End Select

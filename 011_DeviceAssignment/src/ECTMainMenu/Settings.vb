@@ -1,11 +1,11 @@
-Imports GallaNor
-Imports GallaNor.EvneZa
-Imports GallaNor.RegistryUtilityModule
-Imports GallaNor.MathModule
-Imports GallaNor.FontModule
-Imports GallaNor.NetworkModule
-Imports GallaNor.FormAndControlModule
-Imports GallaNor.CommonModuleAC
+Imports CalneZa
+Imports CalneZa.EvneZa
+Imports CalneZa.RegistryUtilityModule
+Imports CalneZa.MathModule
+Imports CalneZa.FontModule
+Imports CalneZa.NetworkModule
+Imports CalneZa.FormAndControlModule
+Imports CalneZa.CommonModuleAC
 Imports EctMain
 Imports System.IO
 

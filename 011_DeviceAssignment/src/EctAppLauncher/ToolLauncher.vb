@@ -1,9 +1,9 @@
 Imports System.Windows.Forms
 Imports GallaNor.ConstModule
-Imports GallaNor.ProcessAndWindowModule
-Imports GallaNor.EvneZa
-Imports GallaNor.RegistryUtilityModule
-Imports GallaNor.CommonModuleAC
+Imports CalneZa.ProcessAndWindowModule
+Imports CalneZa.EvneZa
+Imports CalneZa.RegistryUtilityModule
+Imports CalneZa.CommonModuleAC
 Imports EctMain
 Namespace EctAppLauncher
 Module ToolLauncher

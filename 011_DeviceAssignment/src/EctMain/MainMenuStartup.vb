@@ -5,7 +5,8 @@ Imports System.IO
 Imports System.Text
 Imports System.Runtime.InteropServices
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
+Imports EvneZa = CalneZa.EvneZa
 Imports ECTCheckSumProvider
 Imports DorroLio
 Imports CompressionP
@@ -95,7 +96,7 @@ Module MainMenuStartup
             MsgBox("Can't find 'ECServer TCP/IP'!" & vbCrLf & "Install ECServer TCP/IP application.", MsgBoxStyle.Critical, "Error")
             FatalExit("no communication server")
         Else
-            Dim thisdeb As VersionModule.MyVersion = GallaNor.BriraLix.DeviceDatabaseEvolutionVersion()
+            Dim thisdeb As VersionModule.MyVersion = CalneZa.BriraLix.DeviceDatabaseEvolutionVersion()
             Dim compatibleVersion As VersionModule.MyVersion
             compatibleVersion.Major = 4
             compatibleVersion.Minor = 12
@@ -1109,8 +1110,8 @@ Module MainMenuStartup
     Public DeviceListLoaded As Boolean
     Public IsCalibrationEditing As Boolean
     Public SplashShown As Boolean
-    Public AboutDialog As GallaNor.AboutBox
-    Public GeneralSettings As GallaNor.ECTGPSettings
+    Public AboutDialog As CalneZa.AboutBox
+    Public GeneralSettings As CalneZa.ECTGPSettings
     Public SharedData As EvmeLor
     Public ServerNodes As List(Of TalvaLor.ECTServerNode)
 

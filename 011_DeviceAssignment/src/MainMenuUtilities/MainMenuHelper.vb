@@ -1,13 +1,13 @@
 Imports TalvaLor
 Imports DorroLio
-Imports GallaNor
+Imports CalneZa
 Imports System.Runtime.InteropServices
 Imports DevComponents.DotNetBar
 Imports System.IO
-Imports GallaNor.FileModule
-Imports GallaNor.VersionModule
+Imports CalneZa.FileModule
+Imports CalneZa.VersionModule
 Imports RemoteDeviceManagementInterface
-Imports GallaNor.RegistryUtilityModule
+Imports CalneZa.RegistryUtilityModule
 Imports EctMain
 
 Namespace MainMenuUtilities
@@ -21,9 +21,9 @@ Module MainMenuHelper
     ''' Shows a message box when the server is missing, so callers get UI as well as the Boolean.
     ''' </summary>
     Public Function IsEfiCommServerInstalled() As Boolean
-        Dim classNameRegistryValue As String = GallaNor.RegistryUtilityModule.GetEcuComServerRegistryValue("Class")
-        Dim winNameRegistryValue As String = GallaNor.RegistryUtilityModule.GetEcuComServerRegistryValue("WinName")
-        Dim InstallDirRegistryValue As String = GallaNor.RegistryUtilityModule.GetEcuComServerRegistryValue("FileName")
+        Dim classNameRegistryValue As String = CalneZa.RegistryUtilityModule.GetEcuComServerRegistryValue("Class")
+        Dim winNameRegistryValue As String = CalneZa.RegistryUtilityModule.GetEcuComServerRegistryValue("WinName")
+        Dim InstallDirRegistryValue As String = CalneZa.RegistryUtilityModule.GetEcuComServerRegistryValue("FileName")
 
         ' File.Exists returns False for an empty or null path, so a missing registry value counts
         ' as not installed. Only the FileName value decides the result.
@@ -59,8 +59,8 @@ Module MainMenuHelper
     End Function
 #End Region
 
-    Public Function GetAppVersion() As GallaNor.VersionModule.MyVersion
-        Dim result As GallaNor.VersionModule.MyVersion
+    Public Function GetAppVersion() As CalneZa.VersionModule.MyVersion
+        Dim result As CalneZa.VersionModule.MyVersion
         result.Major = My.Application.Info.Version.Major
         result.Minor = My.Application.Info.Version.Minor
         result.Build = My.Application.Info.Version.Build
@@ -150,7 +150,7 @@ Module MainMenuHelper
         ToastNotification.ToastBackColor = Color.LightGreen
         ToastNotification.ToastForeColor = Color.Black
         ' A new Font is built on every call, so a change to FontScale shows on the next toast.
-        ToastNotification.ToastFont = New System.Drawing.Font("Microsoft Sans Serif", GallaNor.FontModule.GetCustomFontSize(FontScale))
+        ToastNotification.ToastFont = New System.Drawing.Font("Microsoft Sans Serif", CalneZa.FontModule.GetCustomFontSize(FontScale))
         Dim position As eToastPosition = eToastPosition.MiddleCenter
         ToastNotification.Show(My.Forms.MainMenuForm, T_Str, My.Resources.ResourceManager.GetObject("green_check_32"), Len(T_Str) * 50, glowColor, position)
     End Sub
@@ -161,7 +161,7 @@ Module MainMenuHelper
         Dim glowColor As eToastGlowColor = eToastGlowColor.Blue
         ToastNotification.ToastBackColor = Color.Orange
         ToastNotification.ToastForeColor = Color.DarkBlue
-        ToastNotification.ToastFont = New System.Drawing.Font("Microsoft Sans Serif", GallaNor.FontModule.GetCustomFontSize(FontScale))
+        ToastNotification.ToastFont = New System.Drawing.Font("Microsoft Sans Serif", CalneZa.FontModule.GetCustomFontSize(FontScale))
         Dim position As eToastPosition = eToastPosition.MiddleCenter
         ' Zero means a duration based on length. Any other value is used as given in milliseconds.
         If Delay_MS = 0 Then Delay_MS = Len(T_Str) * 50

@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports TalvaLor
 Imports DorroLio
-Imports GallaNor
+Imports CalneZa
 Imports ECTSCLibrary2
 Imports EctMain
 Imports RemotableChartValueGetSetStartStop

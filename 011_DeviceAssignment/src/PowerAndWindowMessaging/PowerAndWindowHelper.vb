@@ -1,5 +1,5 @@
 Imports System.Runtime.InteropServices
-Imports GallaNor
+Imports CalneZa
 
 Namespace PowerAndWindowMessaging
 

@@ -4,7 +4,7 @@ Imports System.Windows
 Imports System.IO
 Imports Microsoft.Win32
 Imports System.Runtime.InteropServices
-Imports GallaNor
+Imports CalneZa
 Imports DorroLio
 Imports EctMain
 Imports Resources2
@@ -909,7 +909,7 @@ Module ProfileModule
 	Public Function StartProfileEditor(ByVal avvia_afterwards As Boolean, ByVal ask As Boolean) As Boolean
 
 		' cerca la finestra del device editor manager
-		Dim win As Boolean = GallaNor.ProcessAndWindowModule.ProcessDefinedByWindowNameExists("ELVENO_ECTDN_DEVICEEDITOR_MSG_MANAGER")
+		Dim win As Boolean = CalneZa.ProcessAndWindowModule.ProcessDefinedByWindowNameExists("ELVENO_ECTDN_DEVICEEDITOR_MSG_MANAGER")
 		' se trovata esce
 		If win Then Return False
 

@@ -12,7 +12,7 @@ Public Module ProfileFileScanner
 
         System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
 
-        Dim mPathWorkspace As String = GallaNor.EvneZa.GetWorkspaceDirectory("")
+        Dim mPathWorkspace As String = CalneZa.EvneZa.GetWorkspaceDirectory("")
 
         m = New Collection
 
@@ -33,7 +33,7 @@ Public Module ProfileFileScanner
         For X As Integer = 0 To UBound(listFile)
             Dim FInfo As System.IO.FileInfo = APs2JuSpwoL7pPs1CZ.YKGLn1ap6MrYJ2OZhE.FileInfoProvider.FileSystem.GetFileInfo(listFile(X))
             Dim mFileExtension As String = FInfo.Extension
-            Dim mFileName As String = Microsoft.VisualBasic.Left(FInfo.Name, GallaNor.StringModule.SafeLen(FInfo.Name) - GallaNor.StringModule.SafeLen(mFileExtension))
+            Dim mFileName As String = Microsoft.VisualBasic.Left(FInfo.Name, CalneZa.StringModule.SafeLen(FInfo.Name) - CalneZa.StringModule.SafeLen(mFileExtension))
 
             ' The test ignores case. Renamed backups end in .BAK or .BAKn, so later scans skip
             ' them.
@@ -52,7 +52,7 @@ Public Module ProfileFileScanner
                     End If
                     mDataSet.Dispose()
                 Catch ex As Exception
-                    GallaNor.CommonModuleAC.SuperDebugPrint("catch: " & ex.Message)
+                    CalneZa.CommonModuleAC.SuperDebugPrint("catch: " & ex.Message)
                     '(+) PATCH KLLIFKOS939
                     Dim mFileBackUpName As String = FInfo.FullName & ".BAK"
                     ' Example: if p.xml.BAK exists, the name tries p.xml.BAK1, then p.xml.BAK2,

@@ -4,7 +4,7 @@ Imports System.Runtime.Remoting
 Imports System.Runtime.Remoting.Channels
 Imports System.Runtime.Remoting.Channels.Ipc
 Imports System.Runtime.Serialization.Formatters
-Imports GallaNor
+Imports CalneZa
 
 Namespace RemotingHost
     Module RemotingServerModule

@@ -1,5 +1,5 @@
 Imports System.IO
-Imports GallaNor
+Imports CalneZa
 
 Namespace ToolMenuControl
 Module ToolLauncherModule

@@ -1,6 +1,6 @@
 Option Explicit On
 
-Imports GallaNor
+Imports CalneZa
 
 Namespace WindowStateNotifier
 

@@ -1,5 +1,5 @@
 Imports System.IO
-Imports GallaNor
+Imports CalneZa
 Imports EctMain
 Imports ProfileManagement
 Imports EctAppLauncher
@@ -20,7 +20,7 @@ Module WorkspaceManager
 
 	Public Sub OpenWorkspace()
 		Dim multi_text As String = LanguageHelper.GetText("OPEN_EWS_TITLE", "STANDARD_OPEN")
-		Dim Direct As String = GallaNor.GetWorkspaceDirectory()
+		Dim Direct As String = CalneZa.GetWorkspaceDirectory()
 		Dim tipoFileName As String
 			
 		If Directory.Exists(Direct) = False Then
@@ -52,7 +52,7 @@ Module WorkspaceManager
 	
 	Public Sub SaveWorkspace()
 		Dim multi_text As String = LanguageHelper.GetText("SAVE_EWS_TITLE", "STANDARD_SAVE")
-		Dim Direct As String = GallaNor.GetWorkspaceDirectory()
+		Dim Direct As String = CalneZa.GetWorkspaceDirectory()
 		Dim tipoFileName As String
 			
 		If Directory.Exists(Direct) = False Then
@@ -98,7 +98,7 @@ Module WorkspaceManager
 		
 		If File.Exists(file_name) = False Then Exit Sub
 
-		Direct = GallaNor.GetWorkspaceDirectory()
+		Direct = CalneZa.GetWorkspaceDirectory()
 		If Directory.Exists(Direct) = False Then
 			Exit Sub
 		End If
@@ -123,7 +123,7 @@ Module WorkspaceManager
                             ' in single quotes.
                             If ProfileModule.SelectUserProfile(Profile) = False Then
                                 If bNoMsgBox = False Then
-                                    GallaNor.Gestione_MsgBox(MainMenuForm, My.Application.Info.Title, LanguageHelper.MessageTable, LanguageHelper.MessageTitles, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 17, "'" & Profile & "'")
+                                    CalneZa.Gestione_MsgBox(MainMenuForm, My.Application.Info.Title, LanguageHelper.MessageTable, LanguageHelper.MessageTitles, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 17, "'" & Profile & "'")
                                 End If
                                 Exit Sub
                             End If
@@ -133,7 +133,7 @@ Module WorkspaceManager
                             ' Str puts a leading space before positive numbers and Trim removes
                             ' it. Language index 3 gives "L3".
                             MainMenuStartup.ProductName = "L" & Trim(Str(MainMenuStartup.LanguageIndex))
-                            GallaNor.SetJalriRiaSettingRegistryValue("Default Language", MainMenuStartup.LanguageIndex)
+                            CalneZa.SetJalriRiaSettingRegistryValue("Default Language", MainMenuStartup.LanguageIndex)
 
                             ToolLauncher.LoadLanguageSetting()
 
@@ -211,7 +211,7 @@ Module WorkspaceManager
 			Return bResult
 		End If
 
-		Direct = GallaNor.GetWorkspaceDirectory()
+		Direct = CalneZa.GetWorkspaceDirectory()
 		If Directory.Exists(Direct) = False Then
 			Return bResult
 		End If
@@ -230,7 +230,7 @@ Module WorkspaceManager
                         ' Selecting the profile here changes the current user even if validation
                         ' then fails. Unlike the import, this message is always shown.
                         If ProfileModule.SelectUserProfile(Profile_) = False Then
-                            GallaNor.Gestione_MsgBox(MainMenuForm, My.Application.Info.Title, LanguageHelper.MessageTable, LanguageHelper.MessageTitles, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 17, "'" & Profile_ & "'")
+                            CalneZa.Gestione_MsgBox(MainMenuForm, My.Application.Info.Title, LanguageHelper.MessageTable, LanguageHelper.MessageTitles, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 17, "'" & Profile_ & "'")
                             Return False
                         End If
 						ProfileModule.InitializeCurrentUser()
@@ -374,7 +374,7 @@ Module WorkspaceManager
 				StrCmd = StrCmd & pair.Key & ": " & String.Join(", ",pair.Value.ToArray()) & Environment.NewLine
 			Next
 			Dim ss_local() As String = {StrCmd}
-            GallaNor.Gestione_MsgBox(MainMenuForm, My.Application.Info.Title, LanguageHelper.MessageTable, LanguageHelper.MessageTitles, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly,  &H55, ss_local)
+            CalneZa.Gestione_MsgBox(MainMenuForm, My.Application.Info.Title, LanguageHelper.MessageTable, LanguageHelper.MessageTitles, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly,  &H55, ss_local)
 		End If
 		Return bResult
 
@@ -390,7 +390,7 @@ Module WorkspaceManager
 	''' written.
 	''' </summary>
 	Public Sub CollectAndWriteWorkspace(ByVal WorkspaceFileName As String)
-		Dim Direct As String = GallaNor.GetWorkspaceDirectory()
+		Dim Direct As String = CalneZa.GetWorkspaceDirectory()
 
 		If Directory.Exists(Direct) = False Then
 			Exit Sub
@@ -416,7 +416,7 @@ Module WorkspaceManager
 			End If
 			
 			WindowNotifier.IsInitialized = False
-			SuperSendMessage(CalibrationManagerWindowHandle, GallaNor.CommonModuleAC.WM_ECTDN_SAVE_WORKSPACE, 0, 0)
+			SuperSendMessage(CalibrationManagerWindowHandle, CalneZa.CommonModuleAC.WM_ECTDN_SAVE_WORKSPACE, 0, 0)
 			
 			Dim sw As New Stopwatch
 	        sw.Start()
@@ -611,7 +611,7 @@ Module WorkspaceManager
     ''' </summary>
     Public Sub ClearWorkspaceTemp()
 		ExportInProgress = False
-		Dim Direct As String = GallaNor.GetWorkspaceDirectory()
+		Dim Direct As String = CalneZa.GetWorkspaceDirectory()
 		If Directory.Exists(Direct) = False Then
 			Exit Sub
 		End If

@@ -45,10 +45,10 @@ Public Module SystemSupportModule
     ''' skips the second, and nothing is reported.
     ''' </summary>
     Public Sub BroadcastCalibrationData(e As Bee0aRmI6ZehrxrAfWE.zlKi4Uml1V1Atst5fmQ.CalibrationEventArgs)
-        Dim mData As GallaNor.EvneZa.PassaggioDatiEditazioneCalibrazione = e.WfNySGSYje
+        Dim mData As CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione = e.WfNySGSYje
         Try
 #Region "DISPLAY"
-            Dim windowHandle As IntPtr = GallaNor.ProcessAndWindowModule.FindProcessByWindowName(Nothing, GallaNor.ConstantsModule.ECTDNDisplayMessageManagerWindowsName, True)
+            Dim windowHandle As IntPtr = CalneZa.ProcessAndWindowModule.FindProcessByWindowName(Nothing, CalneZa.ConstantsModule.ECTDNDisplayMessageManagerWindowsName, True)
             ' A zero handle means no window with that name was found, and that window is simply
             ' skipped.
             If windowHandle.ToInt32 <> 0 Then
@@ -58,27 +58,27 @@ Public Module SystemSupportModule
                 ' ToByteArray must return at least StructureSize bytes, or Copy throws and the
                 ' remaining sends are skipped.
                 Marshal.Copy(ab, 0, ipBuffer, mData.StructureSize)
-                Dim cds As New GallaNor.MessageModule.COPYDATASTRUCT
+                Dim cds As New CalneZa.MessageModule.COPYDATASTRUCT
                 ' cbData is the byte count the receiver reads from lpData, so it must equal the
                 ' number of bytes copied into ipBuffer.
                 cds.cbData = mData.StructureSize
                 cds.dwData = System.IntPtr.Zero
                 cds.lpData = ipBuffer
-                GallaNor.MessageModule.SuperSendMessageCopy(windowHandle, GallaNor.ConstantsModule.WM_COPYDATA, 1001, cds)
+                CalneZa.MessageModule.SuperSendMessageCopy(windowHandle, CalneZa.ConstantsModule.WM_COPYDATA, 1001, cds)
             End If
 #End Region
 #Region "CALIBRAZIONE"
-            windowHandle = GallaNor.ProcessAndWindowModule.FindProcessByWindowName(Nothing, GallaNor.ConstantsModule.ECTDNCalibrationMessageManagerWindowsName, True)
+            windowHandle = CalneZa.ProcessAndWindowModule.FindProcessByWindowName(Nothing, CalneZa.ConstantsModule.ECTDNCalibrationMessageManagerWindowsName, True)
             If windowHandle.ToInt32 <> 0 Then
                 Dim ab(0 To mData.StructureSize) As Byte
                 ab = mData.ToByteArray
                 Dim ipBuffer As IntPtr = Marshal.AllocCoTaskMem(mData.StructureSize)
                 Marshal.Copy(ab, 0, ipBuffer, mData.StructureSize)
-                Dim cds As New GallaNor.MessageModule.COPYDATASTRUCT
+                Dim cds As New CalneZa.MessageModule.COPYDATASTRUCT
                 cds.cbData = mData.StructureSize
                 cds.dwData = System.IntPtr.Zero
                 cds.lpData = ipBuffer
-                GallaNor.MessageModule.SuperSendMessageCopy(windowHandle, GallaNor.ConstantsModule.WM_COPYDATA, 1001, cds)
+                CalneZa.MessageModule.SuperSendMessageCopy(windowHandle, CalneZa.ConstantsModule.WM_COPYDATA, 1001, cds)
             End If
 #End Region
         Catch
@@ -92,37 +92,37 @@ Public Module SystemSupportModule
     ''' MMClient2 for calibration.
     ''' </summary>
     Public Sub RelayCalibrationData(e As Bee0aRmI6ZehrxrAfWE.zlKi4Uml1V1Atst5fmQ.CalibrationEventArgs)
-        Dim mData As GallaNor.EvneZa.PassaggioDatiEditazioneCalibrazione = e.WfNySGSYje
+        Dim mData As CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione = e.WfNySGSYje
         Try
 #Region "DISPLAY"
             If Not (mData.ECTModifierClientID = clslocal.CLIENTID) Then
-                Dim windowHandle As IntPtr = GallaNor.ProcessAndWindowModule.FindProcessByWindowName(Nothing, GallaNor.ConstantsModule.ECTDNDisplayMessageManagerWindowsName, True)
+                Dim windowHandle As IntPtr = CalneZa.ProcessAndWindowModule.FindProcessByWindowName(Nothing, CalneZa.ConstantsModule.ECTDNDisplayMessageManagerWindowsName, True)
                 If windowHandle.ToInt32 <> 0 Then
                     Dim ab(0 To mData.StructureSize) As Byte
                     ab = mData.ToByteArray
                     Dim ipBuffer As IntPtr = Marshal.AllocCoTaskMem(mData.StructureSize)
                     Marshal.Copy(ab, 0, ipBuffer, mData.StructureSize)
-                    Dim cds As New GallaNor.MessageModule.COPYDATASTRUCT
+                    Dim cds As New CalneZa.MessageModule.COPYDATASTRUCT
                     cds.cbData = mData.StructureSize
                     cds.dwData = System.IntPtr.Zero
                     cds.lpData = ipBuffer
-                    GallaNor.MessageModule.SuperSendMessageCopy(windowHandle, GallaNor.ConstantsModule.WM_COPYDATA, 1301, cds)
+                    CalneZa.MessageModule.SuperSendMessageCopy(windowHandle, CalneZa.ConstantsModule.WM_COPYDATA, 1301, cds)
                 End If
             End If
 #End Region
 #Region "CALIBRAZIONE"
             If Not (mData.ECTModifierClientID = clslocal.MMClient2) Then
-                Dim windowHandle As IntPtr = GallaNor.ProcessAndWindowModule.FindProcessByWindowName(Nothing, GallaNor.ConstantsModule.ECTDNCalibrationMessageManagerWindowsName, True)
+                Dim windowHandle As IntPtr = CalneZa.ProcessAndWindowModule.FindProcessByWindowName(Nothing, CalneZa.ConstantsModule.ECTDNCalibrationMessageManagerWindowsName, True)
                 If windowHandle.ToInt32 <> 0 Then
                     Dim ab(0 To mData.StructureSize) As Byte
                     ab = mData.ToByteArray
                     Dim ipBuffer As IntPtr = Marshal.AllocCoTaskMem(mData.StructureSize)
                     Marshal.Copy(ab, 0, ipBuffer, mData.StructureSize)
-                    Dim cds As New GallaNor.MessageModule.COPYDATASTRUCT
+                    Dim cds As New CalneZa.MessageModule.COPYDATASTRUCT
                     cds.cbData = mData.StructureSize
                     cds.dwData = System.IntPtr.Zero
                     cds.lpData = ipBuffer
-                    GallaNor.MessageModule.SuperSendMessageCopy(windowHandle, GallaNor.ConstantsModule.WM_COPYDATA, 1301, cds)
+                    CalneZa.MessageModule.SuperSendMessageCopy(windowHandle, CalneZa.ConstantsModule.WM_COPYDATA, 1301, cds)
                 End If
             End If
 #End Region

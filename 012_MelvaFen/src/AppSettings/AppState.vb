@@ -1,16 +1,16 @@
 Imports System.IO
-Imports GallaNor.CommonModuleAC
+Imports CalneZa.CommonModuleAC
 Imports GallaNor.LanguageModuleAC
 Imports GallaNor.DataBaseModuleAC
 Imports GallaNor.RegistryUtilityModuleCustom
-Imports GallaNor.MessageModule
-Imports GallaNor.FormAndControlModule
+Imports CalneZa.MessageModule
+Imports CalneZa.FormAndControlModule
 Imports GallaNor.DataSign
 Imports GallaNor.ECTFunctionsModule
-Imports GallaNor.RegistryUtilityModule
-Imports GallaNor.EvneZa
+Imports CalneZa.RegistryUtilityModule
+Imports CalneZa.EvneZa
 Imports System.Drawing.Color
-Imports GallaNor
+Imports CalneZa
 Imports MenuDataAccess
 
 Namespace AppSettings
@@ -42,7 +42,7 @@ Module AppState
     'Variabile contenente l'informzione se richiesta visualizzazione cancellati
     Public ShowDeletedRecords As Boolean = False
     Public LastErrorText As String
-    Public AboutForm As GallaNor.AboutBox
+    Public AboutForm As CalneZa.AboutBox
     Public ApplicationDirectory As String
 
     'Gestione Lingua Corrente 
@@ -138,7 +138,7 @@ Module AppState
         My.Settings.Upgrade()
 
         'Carica About Box
-        AboutForm = New GallaNor.AboutBox(My.Application.Info)
+        AboutForm = New CalneZa.AboutBox(My.Application.Info)
         ApplicationDirectory = My.Application.Info.DirectoryPath
 
         SendDebugMessage(5, "Mem 0")
@@ -147,8 +147,8 @@ Module AppState
         CreateMenuDataSets()
 
         'Carica Menu del FILE in (ECTCONTS)
-        GallaNor.EvneZa.CaricaFileMenu("MelvaFen", MainMenuData)
-        GallaNor.EvneZa.CaricaFileMenu("MelsaVik", CommonMenuData)
+        CalneZa.EvneZa.CaricaFileMenu("MelvaFen", MainMenuData)
+        CalneZa.EvneZa.CaricaFileMenu("MelsaVik", CommonMenuData)
 
         'Inizializzazione Directories file Utente
         InitializeUserName()

@@ -1,14 +1,14 @@
 Imports System.Resources
-Imports GallaNor.CommonModuleAC
+Imports CalneZa.CommonModuleAC
 Imports GallaNor.LanguageModuleAC
 Imports GallaNor.DataBaseModuleAC
 Imports GallaNor.RegistryUtilityModuleCustom
-Imports GallaNor.MessageModule
-Imports GallaNor.FormAndControlModule
+Imports CalneZa.MessageModule
+Imports CalneZa.FormAndControlModule
 Imports GallaNor.DataSign
 Imports GallaNor.ECTFunctionsModule
-Imports GallaNor.RegistryUtilityModule
-Imports GallaNor.EvneZa
+Imports CalneZa.RegistryUtilityModule
+Imports CalneZa.EvneZa
 Imports AppSettings
 
 Namespace MenuDataAccess
@@ -75,15 +75,15 @@ Module MenuDataHelper
     End Sub
 
     Public Function GetMainMenuItem(ByVal menuKey As String) As String
-        Return GallaNor.EvneZa.GetMenuItem(MainMenuData, "MainMenuForm", AppState.LanguageCode, menuKey, "", Nothing, False)
+        Return CalneZa.EvneZa.GetMenuItem(MainMenuData, "MainMenuForm", AppState.LanguageCode, menuKey, "", Nothing, False)
     End Function
 
     Public Function GetCommandMenuItem(ByVal itemKey As String, ByVal subKey As String) As String
-        Return GallaNor.EvneZa.GetMenuItem(MainMenuData, "CmdOpenFile", AppState.LanguageCode, itemKey, subKey, Nothing, False)
+        Return CalneZa.EvneZa.GetMenuItem(MainMenuData, "CmdOpenFile", AppState.LanguageCode, itemKey, subKey, Nothing, False)
     End Function
 
     Public Function GetFormMenuItem(ByVal formName As String, ByVal itemKey As String) As String
-        Return GallaNor.EvneZa.GetMenuItem(MainMenuData, formName, AppState.LanguageCode, itemKey, "", Nothing, False)
+        Return CalneZa.EvneZa.GetMenuItem(MainMenuData, formName, AppState.LanguageCode, itemKey, "", Nothing, False)
     End Function
 
     Public Function GetToolTipParts(ByVal toolName As String) As String()
@@ -91,7 +91,7 @@ Module MenuDataHelper
         ' Nothing.
         Dim parts(2) As String
         Dim found As Boolean = False
-        Dim toolTipText As String = GallaNor.EvneZa.GetMenuItem(MainMenuData, "ToolTip", AppState.LanguageCode, Trim(UCase(toolName)), "", Nothing, found)
+        Dim toolTipText As String = CalneZa.EvneZa.GetMenuItem(MainMenuData, "ToolTip", AppState.LanguageCode, Trim(UCase(toolName)), "", Nothing, found)
         If found Then
             parts = Split(toolTipText, "@.@")
         End If
@@ -107,7 +107,7 @@ Module MenuDataHelper
         ' calls nest.
         Dim previousState As Boolean = AppState.IsMessageBoxActive
         AppState.IsMessageBoxActive = True
-        Dim result As MsgBoxResult = GallaNor.FormAndControlModule.Gestione_MsgBox(owner, My.Application.Info.Title, messageData, commonMessageData, messageKey, style, messageNumber, parameters)
+        Dim result As MsgBoxResult = CalneZa.FormAndControlModule.Gestione_MsgBox(owner, My.Application.Info.Title, messageData, commonMessageData, messageKey, style, messageNumber, parameters)
         AppState.IsMessageBoxActive = previousState
         Return result
     End Function

@@ -1,5 +1,5 @@
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
 Imports Asap3ClassLibrary
 
 Namespace Asap3

@@ -3,7 +3,8 @@ Option Strict On
 Option Explicit On
 
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
+Imports EvneZa = CalneZa.EvneZa
 Imports DorroLio
 Imports Asap3ClassLibrary
 Imports AppGlobals
@@ -268,7 +269,7 @@ NON_VISIBILE_BTN:
         If Me.Enabled = True Then
             parametro = ""
             ' The appended "@" gives the text after "COM" a closing delimiter.
-            GallaNor.StringModule.EstrapolaStringaFraDelimitatori(1, ListaCOM_ASAP.SelectedItem.ToString + "@", "COM", "@", parametro, valoreritornato, lunghezzastringa, False)
+            CalneZa.StringModule.EstrapolaStringaFraDelimitatori(1, ListaCOM_ASAP.SelectedItem.ToString + "@", "COM", "@", parametro, valoreritornato, lunghezzastringa, False)
             Dim temp_dato_int As Integer = CInt(Val(parametro))
 
             ' For example, "COM3" gives 3, which is stored as 2. If nothing is extracted, Val("")

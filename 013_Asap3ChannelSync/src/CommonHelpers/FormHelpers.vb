@@ -1,5 +1,5 @@
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
 Imports DorroLio
 Imports DorvaDorClassLibrary
 Namespace CommonHelpers
@@ -89,7 +89,7 @@ Module FormHelpers
     End Function
 
     Function GetOpenFileMenuItem(ListName As String, ByVal ItemName As String) As String
-        Return GallaNor.EvneZa.GetMenuItem(ListName, ItemName)
+        Return CalneZa.EvneZa.GetMenuItem(ListName, ItemName)
     End Function
     Function ShowMessage(ByVal Chiamata As Form, ByVal Testo As String,
                              Optional ByVal MsgBox_Style As MsgBoxStyle = MsgBoxStyle.OkOnly,
@@ -97,7 +97,7 @@ Module FormHelpers
         Dim SafeVar As Boolean = AllowVariableWindowChange
         AllowVariableWindowChange = True
         Dim MsgBoxImage As MessageBoxIcon = MessageBoxIcon.None
-        Dim res As MsgBoxResult = GallaNor.FormAndControlModule.Gestione_MsgBox(Chiamata, MsgBox_DekiruNa, Testo, MsgBox_Style, MsgBoxImage)
+        Dim res As MsgBoxResult = CalneZa.FormAndControlModule.Gestione_MsgBox(Chiamata, MsgBox_DekiruNa, Testo, MsgBox_Style, MsgBoxImage)
         AllowVariableWindowChange = SafeVar
 
         Return res
@@ -107,12 +107,12 @@ Module FormHelpers
 
         ' AndAlso means CDB is examined only when the freeze status is set. In that case no box is
         ' shown and callers get Abort.
-        If GallaNor.BriraLix.GetFreezeRayStatus() AndAlso CDB.Tables.Contains("frmLog") Then
+        If CalneZa.BriraLix.GetFreezeRayStatus() AndAlso CDB.Tables.Contains("frmLog") Then
             Return MsgBoxResult.Abort
         End If
         Dim SafeVar As Boolean = AllowVariableWindowChange
         AllowVariableWindowChange = True
-        Dim res As MsgBoxResult = GallaNor.FormAndControlModule.Gestione_MsgBox(Chiamata, TheApplicationInterface.Info.Title, CDB, DYS, Argument, Button, Timeout, Values)
+        Dim res As MsgBoxResult = CalneZa.FormAndControlModule.Gestione_MsgBox(Chiamata, TheApplicationInterface.Info.Title, CDB, DYS, Argument, Button, Timeout, Values)
         AllowVariableWindowChange = SafeVar
 
         Return res
@@ -123,7 +123,7 @@ Module FormHelpers
         Dim SafeVar As Boolean = AllowVariableWindowChange
         AllowVariableWindowChange = True
         ' The reply is trimmed, so leading and trailing spaces never reach the caller.
-        Dim res As String = Trim(GallaNor.FormAndControlModule.Gestione_InputBox(Chiamata, TheApplicationInterface.Info.Title, CDB, DYS, Argument, Timeout, Values, variable, NewValue, Flag, EraseValue))
+        Dim res As String = Trim(CalneZa.FormAndControlModule.Gestione_InputBox(Chiamata, TheApplicationInterface.Info.Title, CDB, DYS, Argument, Timeout, Values, variable, NewValue, Flag, EraseValue))
         AllowVariableWindowChange = SafeVar
 
         Return res

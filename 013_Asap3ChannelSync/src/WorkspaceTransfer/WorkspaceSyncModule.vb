@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 Imports Asap3Core
 Imports DeviceBrowser
 Imports ToolWindows

@@ -45,10 +45,10 @@ Module GlobalState
         Dim HRemoteAppWin As IntPtr
         ' Errors in the lookup or the send are ignored, so the notification is only best effort.
         On Error Resume Next
-        HRemoteAppWin = GallaNor.ProcessAndWindowModule.GetWindowHandleFromWindowName(vbNullString, "ELVENO_ECTDN_MAINMENU_MSG_MANAGER")
+        HRemoteAppWin = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(vbNullString, "ELVENO_ECTDN_MAINMENU_MSG_MANAGER")
         ' A zero handle means the main-menu window was not found, and nothing is sent.
         If HRemoteAppWin <> 0 Then
-            GallaNor.MessageModule.SuperSendMessage(HRemoteAppWin, ECTSBLibrary2.ECTConst.WM_ECTDN_NOTIFY, 4, aCode)
+            CalneZa.MessageModule.SuperSendMessage(HRemoteAppWin, ECTSBLibrary2.ECTConst.WM_ECTDN_NOTIFY, 4, aCode)
         End If
     End Sub
 

@@ -1,8 +1,8 @@
 Imports System.Resources
 Imports DevComponents.DotNetBar.SuperGrid
 Imports System.Math
-Imports GallaNor
-Imports GallaNor.StringModule
+Imports CalneZa
+Imports CalneZa.StringModule
 Imports Arction.WinForms.Charting
 Imports DevComponents.DotNetBar
 Imports lib_a2lgen_DN.ModuloA2l

@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 Imports ECTSBLibrary2
 Imports DorroLio
-Imports GallaNor
+Imports CalneZa
 Imports IxdeLio.Generico
 
 Namespace DeviceEditorLauncher

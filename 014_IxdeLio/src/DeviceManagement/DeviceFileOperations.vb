@@ -16,9 +16,9 @@ Imports RemoteDeviceManagementInterface
 Imports ECTSBLibrary2
 Imports ECTSCLibrary2
 Imports ECTSBUILibraryAC
-Imports GallaNor
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.EvneZa
+Imports CalneZa
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.EvneZa
 Imports IxdeLio
 Imports IxdeLio.Generico
 Imports System.ComponentModel

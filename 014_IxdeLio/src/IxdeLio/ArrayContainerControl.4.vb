@@ -229,10 +229,10 @@ Partial Public Class ArrayContainerControl
                                         ' the table needs a VarNameL and a DescL column for each
                                         ' language in use.
                                         ArrayBar.ChangeItem(15, Nothing, _
-                                         GallaNor.StringModule.StringaNonNull(CType(MyNavigator.BindingSource.Current, DataRowView).Row, "VarNameL" & Newlanguageiso), _
+                                         CalneZa.StringModule.StringaNonNull(CType(MyNavigator.BindingSource.Current, DataRowView).Row, "VarNameL" & Newlanguageiso), _
                                                             Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
                                         ArrayBar.ChangeItem(16, Nothing, _
-                                                             GallaNor.StringModule.StringaNonNull(CType(MyNavigator.BindingSource.Current, DataRowView).Row, "DescL" & Newlanguageiso), _
+                                                             CalneZa.StringModule.StringaNonNull(CType(MyNavigator.BindingSource.Current, DataRowView).Row, "DescL" & Newlanguageiso), _
                                                             Nothing, Nothing, _
                                                             Nothing, Nothing, Nothing, _
                                                             Double.NaN, Double.NaN, Nothing)
@@ -241,7 +241,7 @@ Partial Public Class ArrayContainerControl
                                         ' True when ASAPName exists, False otherwise.
                                         If CType(MyNavigator.BindingSource.Current, DataRowView).Row.Table.Columns.Contains("ASAPName") Then
                                             ArrayBar.ChangeItem(17, Nothing, _
-                                                                GallaNor.StringModule.StringaNonNull(CType(MyNavigator.BindingSource.Current, DataRowView).Row, "ASAPName"), _
+                                                                CalneZa.StringModule.StringaNonNull(CType(MyNavigator.BindingSource.Current, DataRowView).Row, "ASAPName"), _
                                                                 Nothing, Nothing, CType(True, System.Nullable(Of Boolean)), Nothing, Nothing, _
                                                                 Double.NaN, Double.NaN, Nothing)
                                         Else
@@ -267,20 +267,20 @@ Partial Public Class ArrayContainerControl
                                         End If
 
                                         ArrayBar.ChangeItem(70, Nothing, _
-                                                            GallaNor.StringModule.StringaNonNull(CType(MyNavigator.BindingSource.Current, DataRowView).Row, "Notes"), _
+                                                            CalneZa.StringModule.StringaNonNull(CType(MyNavigator.BindingSource.Current, DataRowView).Row, "Notes"), _
                                                             Nothing, Nothing, _
                                                             Nothing, Nothing, Nothing, _
                                                             Double.NaN, Double.NaN, Nothing)
 
 
                                         ArrayBar.ChangeItem(0, Nothing, _
-                                                            GallaNor.StringModule.StringaNonNull(CType(MyNavigator.BindingSource.Current, DataRowView).Row, "FactoryName"), _
+                                                            CalneZa.StringModule.StringaNonNull(CType(MyNavigator.BindingSource.Current, DataRowView).Row, "FactoryName"), _
                                                             Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
                                         ArrayBar.ChangeItem(5, Nothing, _
-                                                            GallaNor.StringModule.StringaNonNull(CType(MyNavigator.BindingSource.Current, DataRowView).Row, "NByte"), _
+                                                            CalneZa.StringModule.StringaNonNull(CType(MyNavigator.BindingSource.Current, DataRowView).Row, "NByte"), _
                                                             Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
                                         ArrayBar.ChangeItem(3, Nothing, _
-                                                            GallaNor.StringModule.StringaNonNull(CType(MyNavigator.BindingSource.Current, DataRowView).Row, "OffsetByte"), _
+                                                            CalneZa.StringModule.StringaNonNull(CType(MyNavigator.BindingSource.Current, DataRowView).Row, "OffsetByte"), _
                                                             Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
                                         ' Signed, ELFVarType, Exportable and Open are read with no
                                         ' Contains check, so every table shown here must have
@@ -366,7 +366,7 @@ Partial Public Class ArrayContainerControl
                                         Dim errorOccured As Boolean = False
                                         'L'editor mantiene anche interi in esadecimale per gli indirizzi var
 
-                                        startaddr_Long = CType(GallaNor.StringModule.ValTollerante_EsaDecSeparatori(Indirizzo, errorOccured), Long)
+                                        startaddr_Long = CType(CalneZa.StringModule.ValTollerante_EsaDecSeparatori(Indirizzo, errorOccured), Long)
                                         endaddr_Long = startaddr_Long
                                         Dim lung As String = CStr(tmp0.Item(fieldNameF))
 
@@ -375,7 +375,7 @@ Partial Public Class ArrayContainerControl
                                         ' byte the object occupies. For example, start 4096 with
                                         ' NByte 4 gives end 4099, and NByte 0 gives end 4095, one
                                         ' below the start.
-                                        endaddr_Long += CType(GallaNor.StringModule.ValTollerante_EsaDecSeparatori(lung, errorOccured), Long) - 1 '- 1 , altrimenti length appiccica 
+                                        endaddr_Long += CType(CalneZa.StringModule.ValTollerante_EsaDecSeparatori(lung, errorOccured), Long) - 1 '- 1 , altrimenti length appiccica 
                                         'fietro start + length (in bytes) al primo indirizzo disponibile al turno in cui si applica il contatore
                                         If startaddr_Long < Rec.Start_addr_4Hex Or endaddr_Long > Rec.End_addr_4Hex Then
                                             Out_of_Range = True

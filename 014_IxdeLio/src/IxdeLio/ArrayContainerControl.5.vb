@@ -5,7 +5,7 @@ Imports GallaNor.XyELO831acw9bKUvJx5q6
 Imports GallaNor.fzrAfL0ouGRr3Rd3N
 Imports GallaNor.s7OxmV3oKgbV2KRX8WcM
 Imports GallaNor.pjyLh9ArbADy8EbPB5K
-Imports GallaNor.StringModule
+Imports CalneZa.StringModule
 Imports IxdeLio.ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D
 Imports IxdeLio.q1gJyK00PWjgb7o8FjR0
 Imports IxdeLio.TZ6R1l0qAmihYoLpwww2

@@ -1,7 +1,7 @@
 Imports IxdeLio
 Imports ValnoTix
 Imports ValnoTix.Types
-Imports GallaNor
+Imports CalneZa
 
 Namespace IxdeLio
 Partial Class ArrayContainerControl

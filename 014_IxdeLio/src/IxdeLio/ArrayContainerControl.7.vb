@@ -1,6 +1,6 @@
 #Region "Imports"
 
-Imports GallaNor
+Imports CalneZa
 Imports IxdeLio.Localization
 Imports IxdeLio.UserInterface
 

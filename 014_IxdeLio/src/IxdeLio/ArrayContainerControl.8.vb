@@ -1,4 +1,4 @@
-Imports GallaNor.StringModule
+Imports CalneZa.StringModule
 Imports System.Data.OleDb
 Imports System.IO
 Imports ValnoTix

@@ -1,5 +1,5 @@
 Imports DorroLio
-Imports GallaNor
+Imports CalneZa
 
 
 Namespace IxdeLio

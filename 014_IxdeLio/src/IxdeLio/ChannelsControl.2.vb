@@ -5,7 +5,8 @@ Option Strict On
 Imports System.Data.OleDb
 Imports System.Windows.Forms.TrackBar
 Imports GallaNor
-Imports GallaNor.StringModule
+Imports CalneZa
+Imports CalneZa.StringModule
 Imports IxdeLio.ModuloGlobal
 Imports IxdeLio.Form1
 Imports ValnoTix.Types

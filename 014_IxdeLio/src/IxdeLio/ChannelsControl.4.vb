@@ -27,11 +27,11 @@ Partial Public Class ChannelsControl
         Dim letturaEseguita As Boolean
         Dim haErrore As Boolean
         Dim path As String = MyApp.SharedData.Carica_Settaggi(MyApp.RemoteDevice, MyApp.AlterDevice, MyApp.ProgramName, "LoadExtraVariablesDevice", "Directory", False)
-        If path = "" Then path = GallaNor.EvneZa.GET_Directory_Data_ECT("") & "\DEVICE\"
+        If path = "" Then path = CalneZa.EvneZa.GET_Directory_Data_ECT("") & "\DEVICE\"
         ' The dialog repeats until a file is accepted. Cancelling it returns, and a read reporting
         ' an error also returns.
         While (True)
-            If Not GallaNor.DialogModule.ApriFile(MyApp.MainForm, fileScelti, Utility.GetMultiLanguageText("OPEN_DEV_TITLE", "STANDARD_OPEN"), "", Replace(".XML", ".", ""), path, "", False) Then Return
+            If Not CalneZa.DialogModule.ApriFile(MyApp.MainForm, fileScelti, Utility.GetMultiLanguageText("OPEN_DEV_TITLE", "STANDARD_OPEN"), "", Replace(".XML", ".", ""), path, "", False) Then Return
             ' An empty choice or the current device's own file is rejected, and the dialog opens
             ' again.
             If UCase(fileScelti(0)) = "" OrElse UCase(fileScelti(0)) = UCase(MyApp.SharedData.GetDevice_PathAndCompleteName(DeviceModule.CurrentDevice)) Then
@@ -51,7 +51,7 @@ Partial Public Class ChannelsControl
                             If ds.Tables(tableName).Columns.Contains("FactoryName") And ds.Tables(tableName).Columns.Contains("TabAdr") Then
 
                                 'Modify 17.08.2020
-                                MyApp.SharedData.Salva_Settaggi(MyApp.RemoteDevice, MyApp.AlterDevice, MyApp.ProgramName, "LoadExtraVariablesDevice", "Directory", GallaNor.FileModule.GetPath(fileScelti(0)), False, False)
+                                MyApp.SharedData.Salva_Settaggi(MyApp.RemoteDevice, MyApp.AlterDevice, MyApp.ProgramName, "LoadExtraVariablesDevice", "Directory", CalneZa.FileModule.GetPath(fileScelti(0)), False, False)
                                 ' The accepted DataSet stays open because the import reads it
                                 ' below. Only rejected ones are disposed.
                                 Exit While
@@ -82,7 +82,7 @@ Partial Public Class ChannelsControl
             Dim elfErrorText As String = ""
             Dim elfErrorCode As Long = 0
 
-            If GallaNor.BriraLix.ELFExists(ELFHrex, elfDate, elfFound, UserSettings.ElfExistsOption) Then
+            If CalneZa.BriraLix.ELFExists(ELFHrex, elfDate, elfFound, UserSettings.ElfExistsOption) Then
                 'chiedo all'utente se vuole validare anche le variabili dell'altro device
                 Dim strArray2(0) As String
                 strArray2(0) = ""
@@ -99,7 +99,7 @@ Partial Public Class ChannelsControl
 
                         Dim bNewLabelSize As Integer
 
-                        sNewLabelNamePointer = GallaNor.StringModule.StringaNonNull(DeviceModule.DeviceDataSet.Tables("ELFData").Rows(0), "ELFIDStringName")
+                        sNewLabelNamePointer = CalneZa.StringModule.StringaNonNull(DeviceModule.DeviceDataSet.Tables("ELFData").Rows(0), "ELFIDStringName")
                         ' A null label size is passed on as 0.
                         If IsDBNull(DeviceModule.DeviceDataSet.Tables("ELFData").Rows(0).Item("ELFIDStringSize")) Then
                             bNewLabelSize = 0
@@ -440,7 +440,7 @@ Partial Public Class ChannelsControl
             ChannelsModule.OpenSpecificTable()
             ' Rows were appended, so the last row is the last imported channel.
             If DeviceModule.DeviceDataSet.Tables(tableName).Rows.Count > 0 Then ChannelsModule.CreateChannelById(DeviceModule.DeviceDataSet.Tables(tableName).Rows.Count - 1, False)
-            GallaNor.FormAndControlModule.CorreggiRappresentazioneVerticalScrollBarDataGridView(CHANNELS_ALL)
+            CalneZa.FormAndControlModule.CorreggiRappresentazioneVerticalScrollBarDataGridView(CHANNELS_ALL)
             ChannelsModule.CHANNELS2Form(CHANNELS_ALL)
 
             'Added 21.02.2011 

@@ -1,4 +1,5 @@
 Imports GallaNor
+Imports CalneZa
 Imports IxdeLio.ModuliDati
 Imports IxdeLio.ModuliAzione
 Imports IxdeLio.ModuliGenerici

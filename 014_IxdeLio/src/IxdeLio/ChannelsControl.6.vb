@@ -4,11 +4,11 @@ Imports GallaNor.Utilities
 Imports IxdeLio.WaitForms
 Imports IxdeLio.AdcCorrection
 Imports BRISATIX.Siit.Graphics
-Imports GallaNor.FormAndControlModule
+Imports CalneZa.FormAndControlModule
 Imports IxdeLio.Shared
 Imports DorroLio
 Imports IxdeLio.ElaborazioneEsterna
-Imports GallaNor
+Imports CalneZa
 Imports BRISATIX.Siit
 
 Namespace IxdeLio

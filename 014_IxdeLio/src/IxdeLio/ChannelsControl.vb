@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 Imports System.Math
-Imports GallaNor.EvneZa
+Imports CalneZa.EvneZa
 Imports ValnoTix
 Imports ValnoTix.Types
 Imports IxdeLio.SC_Library

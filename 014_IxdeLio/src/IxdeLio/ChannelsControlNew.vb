@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 
 Namespace IxdeLio
 Partial Public Class ChannelsControl
@@ -215,7 +215,7 @@ Partial Public Class ChannelsControl
         ' The copy is filtered and pruned, so DBDati keeps all its rows.
         FormListEridita.My_List = DBDati.Tables("Channels").Copy
 
-        Call GallaNor.DataSetUtilitiesModule.DataTableSelect(FormListEridita.My_List, FiltroRicerca)
+        Call CalneZa.DataSetUtilitiesModule.DataTableSelect(FormListEridita.My_List, FiltroRicerca)
 
         For j As Integer = 0 To RigheRimosse.Count - 1
             Dim tabadr As Integer

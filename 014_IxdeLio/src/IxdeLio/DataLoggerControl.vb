@@ -1,7 +1,7 @@
 Imports DorroLio
-Imports GallaNor.FormAndControlModule
-Imports GallaNor.EvneZa
-Imports GallaNor.StringModule
+Imports CalneZa.FormAndControlModule
+Imports CalneZa.EvneZa
+Imports CalneZa.StringModule
 Namespace IxdeLio
 ''' <summary>
 ''' Panel of data logger settings. Count, size and timeout boxes have their own handlers; the

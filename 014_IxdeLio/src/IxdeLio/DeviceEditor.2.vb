@@ -1,15 +1,15 @@
 Imports System.Data.OleDb
-Imports GallaNor
-Imports GallaNor.CommonModuleAC
+Imports CalneZa
+Imports CalneZa.CommonModuleAC
 
 
 Imports System.Math
 Imports IxdeLio.ECTSCLibrary
 Imports GallaNor.DialogModuleAC
-Imports GallaNor.BriraLix
+Imports CalneZa.BriraLix
 Imports GallaNor.FileFolderModule
-Imports GallaNor.StringModule
-Imports GallaNor.VersionModule
+Imports CalneZa.StringModule
+Imports CalneZa.VersionModule
 
 
 
@@ -297,10 +297,10 @@ Partial Class DeviceEditor
         SpeTabManToolStripMenuItem.Visible = ExpertModeActive
 
 
-        Dim DataBaseVersion As GallaNor.VersionModule.MyVersion
+        Dim DataBaseVersion As CalneZa.VersionModule.MyVersion
         DataBaseVersion = DeviceDatabaseEvolutionVersion()
 
-        Dim VersioneMinimaAbilitata As GallaNor.VersionModule.MyVersion
+        Dim VersioneMinimaAbilitata As CalneZa.VersionModule.MyVersion
         VersioneMinimaAbilitata.Major = 4
         VersioneMinimaAbilitata.Minor = 12
         VersioneMinimaAbilitata.Build = 0

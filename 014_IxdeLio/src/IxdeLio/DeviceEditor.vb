@@ -1,4 +1,4 @@
-Imports GallaNor.MessageModule
+Imports CalneZa.MessageModule
 
 Namespace IxdeLio
 Partial Friend Class DeviceEditor

@@ -2,11 +2,11 @@ Imports System.IO
 Imports System.Runtime.InteropServices
 Imports System.Text
 Imports System.IO.MemoryMappedFiles
-Imports GallaNor
-Imports GallaNor.ProcessAndWindowModule
-Imports GallaNor.EvneZa
-Imports GallaNor.StringModule
-Imports GallaNor.CommonModuleAC
+Imports CalneZa
+Imports CalneZa.ProcessAndWindowModule
+Imports CalneZa.EvneZa
+Imports CalneZa.StringModule
+Imports CalneZa.CommonModuleAC
 Imports TALDARIO
 Imports TALDARIO.ELF
 Imports TALDARIO.ELF.Sections

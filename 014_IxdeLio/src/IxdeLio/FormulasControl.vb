@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 Imports DorroLio
 Imports IxdeLio.FDmodule
 Namespace IxdeLio

@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 
 Namespace IxdeLio
 Public Class FrmDescriptorType
@@ -43,7 +43,7 @@ Public Class FrmDescriptorType
         EvneZa.Carico_lingua_form(BRISATIXForm_Caricamento, BRISATIX_Language, Me, Me.Name, True)
 
         ' If the calibrations are not valid, the list stays empty, which disables OK below.
-        If BRISATIXCalibrationMethods.CalibrazioniValide(MyDb) Then
+        If ECTCalibrationMethods.CalibrazioniValide(MyDb) Then
 
             DorroLio.EFIDbModule.CollegaTabellaALista(MyDb, MyDb.Tables("CalibrationTypes"), DescList, "ID", "Category = " & Str(Categoria))
 

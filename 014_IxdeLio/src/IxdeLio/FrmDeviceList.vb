@@ -2,10 +2,10 @@ Imports System.IO
 Imports DevComponents.DotNetBar.SuperGrid
 Imports DorroLio
 Imports DorroLio.ECTDeviceUILanguageManager
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.DialogModule
-Imports GallaNor.MessageModule
-Imports GallaNor.ProcessAndWindowModule
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.DialogModule
+Imports CalneZa.MessageModule
+Imports CalneZa.ProcessAndWindowModule
 Imports ECTSBUILibraryAC.FormAndControlModule
 Imports ECTSBLibrary2.RegistryUtilityModule
 Imports DeviceManagement

@@ -1,6 +1,6 @@
 Imports ECTCheckSumProvider
 Imports ECTSCLibrary2
-Imports GallaNor
+Imports CalneZa
 Imports DorroLio
 Imports Arction.WinForms.Charting
 Imports Arction.WinForms.Charting.Annotations

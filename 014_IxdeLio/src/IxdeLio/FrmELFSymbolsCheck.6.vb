@@ -1,7 +1,7 @@
 Imports DevComponents.DotNetBar
 Imports DevComponents.DotNetBar.SuperGrid
 Imports System.Windows.Forms.DataGridViewCellStyle
-Imports GallaNor.FormAndControlModule
+Imports CalneZa.FormAndControlModule
 Imports System.Runtime.ExceptionServices
 Imports TALDARIO
 Namespace IxdeLio

@@ -1,5 +1,5 @@
-Imports GallaNor.EvneZa
-Imports GallaNor
+Imports CalneZa.EvneZa
+Imports CalneZa
 Imports DorroLio
 Imports DorroLio.ECTDbModule
 Imports DorroLio.ECTItemsCollections

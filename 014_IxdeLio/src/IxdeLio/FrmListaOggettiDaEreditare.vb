@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports GallaNor
+Imports CalneZa
 
 Namespace IxdeLio
 ''' <summary>

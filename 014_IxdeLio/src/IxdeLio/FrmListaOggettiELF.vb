@@ -1,7 +1,7 @@
 Imports RenmeLor.RenmeLorModule
 Imports System.Windows.Forms.DataGridView
 Imports GallaNor.ECTGenericFileSystemUtils
-Imports GallaNor
+Imports CalneZa
 Imports ZalreTra.FormCRC
 Imports ValnoTix
 Imports System.ComponentModel

@@ -1,5 +1,5 @@
-Imports GallaNor.EvneZa
-Imports GallaNor.StringModule
+Imports CalneZa.EvneZa
+Imports CalneZa.StringModule
 
 Namespace IxdeLio
 Public Class FrmScalingEdit
@@ -808,7 +808,7 @@ Public Class FrmScalingEdit
         frmS.DatiScalatura.ConfermaModifiche = False
 
         frmS.ApplicaStileForm(Me)
-        Call GallaNor.EvneZa.Carico_lingua_form(ModuloImpostazioni.LinguaCorrente, ModuloLingue.DizionarioLingue, Me, Me.Name, True)
+        Call CalneZa.EvneZa.Carico_lingua_form(ModuloImpostazioni.LinguaCorrente, ModuloLingue.DizionarioLingue, Me, Me.Name, True)
 
         ToolTip1.SetToolTip(ScalingPreviewMin, ModuloGenerale.GetML("frmScalingEdit", "TOOLTIP_LIMITSTOSCALING", Nothing))
         ToolTip1.SetToolTip(ScalingPreviewMax, ModuloGenerale.GetML("frmScalingEdit", "TOOLTIP_LIMITSTOSCALING", Nothing))

@@ -1,8 +1,8 @@
 Imports System.IO
 Imports TALDARIO
-Imports GallaNor
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.FileModule
+Imports CalneZa
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.FileModule
 Namespace IxdeLio
 Public Class FrmSpecialFunctions
     ''' <summary>

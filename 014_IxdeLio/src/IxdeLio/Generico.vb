@@ -2,7 +2,7 @@ Imports System.IO
 Imports DorroLio
 Imports ECTSBUILibraryAC
 Imports ECTSBUILibraryAC.FormAndControlModule
-Imports GallaNor
+Imports CalneZa
 Imports RemoteDeviceManagementStartStop
 Imports Remotable32AgentStartStop
 

@@ -1,7 +1,7 @@
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.EvneZa
-Imports GallaNor.FormAndControlModule
-Imports GallaNor.DataSetUtilitiesModule
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.EvneZa
+Imports CalneZa.FormAndControlModule
+Imports CalneZa.DataSetUtilitiesModule
 Imports IxdeLio.DeviceEditorObjectsFacility
 Imports IxdeLio.GeneralFunctionsModule
 

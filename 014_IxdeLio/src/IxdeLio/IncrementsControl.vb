@@ -1,6 +1,6 @@
-Imports GallaNor.EvneZa
-Imports GallaNor.StringModule
-Imports GallaNor.CommonModuleAC
+Imports CalneZa.EvneZa
+Imports CalneZa.StringModule
+Imports CalneZa.CommonModuleAC
 
 Namespace IxdeLio
 Public Class IncrementsControl

@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 
 Namespace IxdeLio
 Partial Public Class InterfaceControl

@@ -1,5 +1,5 @@
-Imports GallaNor
-Imports GallaNor.FormAndControlModule
+Imports CalneZa
+Imports CalneZa.FormAndControlModule
 Namespace IxdeLio
 Partial Public Class MemoryDownloadControl
 

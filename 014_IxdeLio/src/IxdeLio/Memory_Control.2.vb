@@ -6,8 +6,8 @@ Imports DorroLio.CyriTia
 Imports DorroLio.ObsaRex
 Imports GallaNor.Password
 Imports System.ComponentModel.Container
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.FormAndControlModule
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.FormAndControlModule
 Imports DorroLio.TelteBex
 Imports DorroLio.ZenbeDor
 Imports System.Linq

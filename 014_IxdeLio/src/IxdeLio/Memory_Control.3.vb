@@ -1,9 +1,9 @@
 #Region "IMPORT"
 
-Imports GallaNor
+Imports CalneZa
 Imports IxdeLio.DevexModule
-Imports GallaNor.MathModule
-Imports GallaNor.FormAndControlModule
+Imports CalneZa.MathModule
+Imports CalneZa.FormAndControlModule
 Imports DorroLio
 Imports GallaNor.ElfFuzioni
 Imports MathParserTK

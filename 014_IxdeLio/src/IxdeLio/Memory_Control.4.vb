@@ -1,7 +1,7 @@
 #Region "Imports"
 
-Imports GallaNor.CommonModuleAC.FileFolderOperationModule
-Imports GallaNor.CommonModuleAC
+Imports CalneZa.CommonModuleAC.FileFolderOperationModule
+Imports CalneZa.CommonModuleAC
 
 Imports DorroLio.CommonModuleDB.CommonModuleDB
 Imports DorroLio.CommonModuleDB.Repository

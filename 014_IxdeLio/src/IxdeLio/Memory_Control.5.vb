@@ -1,7 +1,7 @@
-Imports GallaNor.EvneZa
-Imports GallaNor.FormAndControlModule
+Imports CalneZa.EvneZa
+Imports CalneZa.FormAndControlModule
 Imports GallaNor.ConstantsAndEnums
-Imports GallaNor.StringModule
+Imports CalneZa.StringModule
 
 Namespace IxdeLio
 Partial Public Class Memory_Control

@@ -6,7 +6,7 @@ Imports RemoteDeviceManagementInterface
 Imports RemoteDeviceManagementStartStop
 Imports Arction.WinForms.Charting
 Imports ValnoTix
-Imports GallaNor
+Imports CalneZa
 Imports lib_a2lgen_DN
 Imports DevComponents.AdvTree
 Imports DevComponents.DotNetBar

@@ -1,4 +1,4 @@
-Imports GallaNor.CommonModuleAC
+Imports CalneZa.CommonModuleAC
 Imports GallaNor.CrcModule
 Imports GallaNor.StringUtilitiesAC
 Imports ECTSCLibrary2

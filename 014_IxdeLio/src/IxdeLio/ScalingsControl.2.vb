@@ -3,8 +3,8 @@ Option Explicit On
 
 
 Imports DevComponents.DotNetBar
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.StringModule
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.StringModule
 Imports DorroLio
 Imports IxdeLio.DeviceEditorUtils
 Namespace IxdeLio

@@ -1,4 +1,4 @@
-Imports GallaNor.CommonModuleAC
+Imports CalneZa.CommonModuleAC
 Imports IxdeLio.CommonModule
 Imports IxdeLio.CommonModuleDEV
 

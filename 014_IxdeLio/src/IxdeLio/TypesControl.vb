@@ -1,6 +1,6 @@
 Imports DorroLioAC.objects
 Imports DorroLioAC.resources
-Imports GallaNor
+Imports CalneZa
 Imports ECTSCLibrary2
 Imports System.Data.OleDb
 Imports System.IO

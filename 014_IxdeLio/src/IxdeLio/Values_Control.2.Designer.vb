@@ -1,6 +1,6 @@
 Imports ValnoTix
 Imports ValnoTix.Types
-Imports GallaNor
+Imports CalneZa
 
 Namespace IxdeLio
 Partial Class Values_Control

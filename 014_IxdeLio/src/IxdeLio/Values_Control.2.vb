@@ -1,6 +1,6 @@
 Imports ValnoTix.PropertyControl
 Imports ValnoTix.Types
-Imports GallaNor
+Imports CalneZa
 Imports DorroLio
 Imports DevComponents.DotNetBar
 Imports ECTCheckSumProvider.CheckSum
@@ -67,7 +67,7 @@ Partial Public Class Values_Control
                                 ElseIf fieldGroupName = "SelectScaling" Then
                                     If eventText = "Click" Then
                                         Dim ScID As String
-                                        ScID = GallaNor.StringModule.StringaNonNull(CType(Values_Navigator.BindingSource.Current, DataRowView).Row, "Var_ScalingID")
+                                        ScID = CalneZa.StringModule.StringaNonNull(CType(Values_Navigator.BindingSource.Current, DataRowView).Row, "Var_ScalingID")
 
                                         If CalibrationValueProxy.SelezionaScalingID(ScID) Then
                                             ' Picking a scaling clears the formula ID before the
@@ -87,7 +87,7 @@ Partial Public Class Values_Control
                                 ElseIf fieldGroupName = "SelectFormula" Then
                                     If eventText = "Click" Then
                                         Dim ScID As String
-                                        ScID = GallaNor.StringModule.StringaNonNull(CType(Values_Navigator.BindingSource.Current, DataRowView).Row, "Var_FormulaID")
+                                        ScID = CalneZa.StringModule.StringaNonNull(CType(Values_Navigator.BindingSource.Current, DataRowView).Row, "Var_FormulaID")
 
                                         If CalibrationValueProxy.SelezionaFormulaID(ScID) Then
                                             If CalibrationValueProxy.LeggiENotificaCampoCliccatoSeCambiato(CType(Values_Navigator.BindingSource.Current, DataRowView).Row, "Var_FormulaID", ScID, True, color, aggiornaListaGruppi, False, False) Then
@@ -150,7 +150,7 @@ Partial Public Class Values_Control
                         Dim InternalValue As Double
                         Select Case propertyItem.Name
                             Case ("Var_MinEdit"), ("Var_MaxEdit")
-                                InternalValue = GallaNor.ValVirgole(TextBoxValue, False)
+                                InternalValue = CalneZa.ValVirgole(TextBoxValue, False)
                                 CalibrationValueProxy.ValoreT_to_ValoreV_floating("Var_", CType(Values_Navigator.BindingSource.Current, DataRowView), InternalValue)
                                 ' The round-trip "R" format keeps every digit of the converted
                                 ' value. The comma is forced to a dot because Val below only

@@ -1,4 +1,4 @@
-Imports GallaNor.StringModule
+Imports CalneZa.StringModule
 Imports ECTSCLibrary2.PERMISSIONS_DB
 Imports System.Runtime.InteropServices
 
@@ -60,14 +60,14 @@ Namespace IxdeLio
                     ValuesBar.ChangeItem(21, Nothing, Nothing, Nothing, Nothing, True, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
                     ValuesBar.ChangeItem(26, Nothing, Nothing, Nothing, Nothing, True, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
                 End If
-                ValuesBar.ChangeItem(21, Nothing, GallaNor.StringModule.NUM_to_STRINGA_decimali_significativi(CDbl(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_Min")), 10, "."), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
-                ValuesBar.ChangeItem(26, Nothing, GallaNor.StringModule.NUM_to_STRINGA_decimali_significativi(CDbl(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_Max")), 10, "."), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+                ValuesBar.ChangeItem(21, Nothing, CalneZa.StringModule.NUM_to_STRINGA_decimali_significativi(CDbl(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_Min")), 10, "."), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+                ValuesBar.ChangeItem(26, Nothing, CalneZa.StringModule.NUM_to_STRINGA_decimali_significativi(CDbl(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_Max")), 10, "."), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
                 ' Min-edit is bounded by Var_Min and Var_MaxEdit, and max-edit by Var_MinEdit and
                 ' Var_Max. With Min 0, Max 100, MinEdit 10 and MaxEdit 90, min-edit may range 0 to
                 ' 90 and max-edit 10 to 100, so the edit range stays inside the full range and
                 ' never inverts.
-                ValuesBar.ChangeItem(22, Nothing, GallaNor.StringModule.NUM_to_STRINGA_decimali_significativi(CDbl(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_MinEdit")), 10, "."), Nothing, Nothing, Nothing, Nothing, Nothing, CDbl(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_Min")), CDbl(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_MaxEdit")), Nothing)
-                ValuesBar.ChangeItem(25, Nothing, GallaNor.StringModule.NUM_to_STRINGA_decimali_significativi(CDbl(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_MaxEdit")), 10, "."), Nothing, Nothing, Nothing, Nothing, Nothing, CDbl(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_MinEdit")), CDbl(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_Max")), Nothing)
+                ValuesBar.ChangeItem(22, Nothing, CalneZa.StringModule.NUM_to_STRINGA_decimali_significativi(CDbl(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_MinEdit")), 10, "."), Nothing, Nothing, Nothing, Nothing, Nothing, CDbl(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_Min")), CDbl(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_MaxEdit")), Nothing)
+                ValuesBar.ChangeItem(25, Nothing, CalneZa.StringModule.NUM_to_STRINGA_decimali_significativi(CDbl(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_MaxEdit")), 10, "."), Nothing, Nothing, Nothing, Nothing, Nothing, CDbl(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_MinEdit")), CDbl(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_Max")), Nothing)
 
                 CheckMinEditMaxEditColors()
 

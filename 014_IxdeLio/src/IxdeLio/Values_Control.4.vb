@@ -1,6 +1,6 @@
 Imports ECTCheckSumProvider.CheckSum
-Imports GallaNor
-Imports GallaNor.StringModule
+Imports CalneZa
+Imports CalneZa.StringModule
 Imports IxdeLio.Form1
 
 

@@ -1,6 +1,7 @@
 Imports GallaNor
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.FormAndControlModule
+Imports CalneZa
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.FormAndControlModule
 
 Namespace IxdeLio
 Public Class VirtualChannelsControl
@@ -620,7 +621,7 @@ Public Class VirtualChannelsControl
                                 trovatodefault = False
                                 ' The folder is remembered only after a valid file is chosen, so
                                 ' the next import starts there.
-                                SHARED_DATA.Salva_Settaggi(REMOTE_DEVICE_MANAGER, ALTER_DEVICE_MODE, SETTINGS_APP_NAME, "LoadExtraVariablesDevice", "Directory", GallaNor.FileModule.GetPath(DATASETS_(0)), trovatodefault, False)
+                                SHARED_DATA.Salva_Settaggi(REMOTE_DEVICE_MANAGER, ALTER_DEVICE_MODE, SETTINGS_APP_NAME, "LoadExtraVariablesDevice", "Directory", CalneZa.FileModule.GetPath(DATASETS_(0)), trovatodefault, False)
                                 Exit Do
                             End If
                         End If

@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 Imports DevComponents.DotNetBar
 
 Namespace IxdeLio

@@ -1,5 +1,6 @@
 Imports ValnoTix.Types
 Imports GallaNor
+Imports CalneZa
 
 Namespace IxdeLio
 Partial Public Class BpControl

@@ -1,6 +1,6 @@
 Imports DorroLio.EFIDbModule
-Imports GallaNor
-Imports GallaNor.StringModule
+Imports CalneZa
+Imports CalneZa.StringModule
 Imports TALDARIO
 
 Namespace IxdeLio

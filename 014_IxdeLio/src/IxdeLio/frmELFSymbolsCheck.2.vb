@@ -6,8 +6,8 @@ Imports ResizerClass
 Imports ECTCoreClassLibrary
 Imports DorroLio
 Imports System.Runtime.InteropServices
-Imports GallaNor.StringModule
-Imports GallaNor.CommonModuleAC
+Imports CalneZa.StringModule
+Imports CalneZa.CommonModuleAC
 Imports DevComponents.DotNetBar.Controls
 Imports ECTCustomControlAC.FormComponentAC
 Imports ECTCriptografatore
@@ -17,7 +17,7 @@ Imports System.Text.RegularExpressions
 Imports GallaNor.SerialModuleAC
 Imports ECTSCLibrary
 Imports DorroLio.FormModule
-Imports GallaNor
+Imports CalneZa
 Imports System.Threading.Thread
 Namespace IxdeLio
 Partial Public Class FrmELFSymbolsCheck

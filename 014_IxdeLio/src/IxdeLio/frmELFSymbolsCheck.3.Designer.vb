@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 
 Namespace IxdeLio
 Partial Class frmELFSymbolsCheck
@@ -114,19 +114,19 @@ Partial Class frmELFSymbolsCheck
         SettingsRoot.AppContext.SharedData.Salva_Settaggi(SettingsRoot.AppContext.RemoteDevice, _
                                              SettingsRoot.AppContext.AlterDevice, _
                                              SettingsRoot.AppContext.DeviceId, "ELFObjectList", "ShowAllExistingItems", _
-                                             CStr(GallaNor.BoolToInt01(machine.My_ShowAllExistingItems)), False, False)
+                                             CStr(CalneZa.BoolToInt01(machine.My_ShowAllExistingItems)), False, False)
         SettingsRoot.AppContext.SharedData.Salva_Settaggi(SettingsRoot.AppContext.RemoteDevice, _
                                               SettingsRoot.AppContext.AlterDevice, _
                                               SettingsRoot.AppContext.DeviceId, "ELFObjectList", "CompleteArrays", _
-                                              CStr(GallaNor.BoolToInt01(machine.My_CompleteArrays)), False, False)
+                                              CStr(CalneZa.BoolToInt01(machine.My_CompleteArrays)), False, False)
         SettingsRoot.AppContext.SharedData.Salva_Settaggi(SettingsRoot.AppContext.RemoteDevice, _
                                               SettingsRoot.AppContext.AlterDevice, _
                                               SettingsRoot.AppContext.DeviceId, "ELFObjectList", "StaticVariables", _
-                                              CStr(GallaNor.BoolToInt01(machine.My_ShowStaticVariables)), False, False)
+                                              CStr(CalneZa.BoolToInt01(machine.My_ShowStaticVariables)), False, False)
         SettingsRoot.AppContext.SharedData.Salva_Settaggi(SettingsRoot.AppContext.RemoteDevice, _
                                               SettingsRoot.AppContext.AlterDevice, _
                                               SettingsRoot.AppContext.DeviceId, "ELFObjectList", "StructuredVariables", _
-                                              CStr(GallaNor.BoolToInt01(machine.My_ShowStructuredVariablesAsArrays)), False, False)
+                                              CStr(CalneZa.BoolToInt01(machine.My_ShowStructuredVariablesAsArrays)), False, False)
 
         strCompleteArrays = Val(SettingsRoot.AppContext.SharedData.Carica_Settaggi(SettingsRoot.AppContext.RemoteDevice, _
                                     SettingsRoot.AppContext.AlterDevice, _

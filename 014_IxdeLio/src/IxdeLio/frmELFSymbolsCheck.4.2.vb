@@ -1,5 +1,5 @@
 Imports TALDARIO
-Imports GallaNor
+Imports CalneZa
 Imports DorroLio
 Imports ECTSCLibrary2
 

@@ -112,7 +112,7 @@ Namespace IxdeLio
 
             CurrentTableGrid.Visible = True
             CurrentTableGrid.Enabled = True
-            GallaNor.FormAndControlModule.CorreggiRappresentazioneVerticalScrollBarDataGridView(CurrentTableGrid)
+            CalneZa.FormAndControlModule.CorreggiRappresentazioneVerticalScrollBarDataGridView(CurrentTableGrid)
 
             AggiornaColoriRighe()
 
@@ -280,7 +280,7 @@ Namespace IxdeLio
 
                     CurrentTableGrid.Enabled = True
                     CurrentTableGrid.Visible = True
-                    GallaNor.FormAndControlModule.CorreggiRappresentazioneVerticalScrollBarDataGridView(CurrentTableGrid)
+                    CalneZa.FormAndControlModule.CorreggiRappresentazioneVerticalScrollBarDataGridView(CurrentTableGrid)
                     AggiornaColoriRighe()
 
 
@@ -350,12 +350,12 @@ Namespace IxdeLio
                             VarStartAddress = CStr(CalTypeRowFilter.Item("Address"))
                             ' If Address cannot be parsed, the start falls back to 0. The end then
                             ' keeps Long.MaxValue, because the inner Try is never reached.
-                            AppState.ProjectContext.CalibrationStartAddress = CLng(GallaNor.StringModule.ValTollerante_EsaDecSeparatori(VarStartAddress, False))
+                            AppState.ProjectContext.CalibrationStartAddress = CLng(CalneZa.StringModule.ValTollerante_EsaDecSeparatori(VarStartAddress, False))
                             Try
                                 ' The end is inclusive: Address 0x8000 with Size 0x100 gives
                                 ' 0x80FF. A size of 0 or less makes the end fall below the start,
                                 ' and that is treated as unbounded.
-                                AppState.ProjectContext.CalibrationEndAddress = AppState.ProjectContext.CalibrationStartAddress + CLng(GallaNor.StringModule.ValTollerante_EsaDecSeparatori(CStr(CalTypeRowFilter.Item("Size")), False)) - 1
+                                AppState.ProjectContext.CalibrationEndAddress = AppState.ProjectContext.CalibrationStartAddress + CLng(CalneZa.StringModule.ValTollerante_EsaDecSeparatori(CStr(CalTypeRowFilter.Item("Size")), False)) - 1
                                 If AppState.ProjectContext.CalibrationEndAddress < AppState.ProjectContext.CalibrationStartAddress Then
                                     AppState.ProjectContext.CalibrationEndAddress = Long.MaxValue
                                 End If

@@ -2,7 +2,7 @@ Imports IxdeLio.SessionHelpers
 Imports AppState
 Imports LanguageCatalog
 Imports MessageHelper
-Imports GallaNor.FormAndControlModule
+Imports CalneZa.FormAndControlModule
 
 Namespace IxdeLio
 Partial Public Class frmELFSymbolsCheck

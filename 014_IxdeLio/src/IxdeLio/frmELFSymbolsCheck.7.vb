@@ -1,5 +1,5 @@
-Imports GallaNor.FormAndControlModule
-Imports GallaNor.StringModule
+Imports CalneZa.FormAndControlModule
+Imports CalneZa.StringModule
 
 Namespace IxdeLio
 Partial Public Class FrmELFSymbolsCheck

@@ -8,13 +8,13 @@ Partial Public Class frmELFSymbolsCheck
 
         If RealTimeSearch.Checked Then
             ' The setting is stored as the text "True" or "False".
-            ResourceLocalizer.AppContext.Settings.SetGeneralSetting("RealTimeSearch", New GallaNor.JalroTec(Boolean.TrueString))
+            ResourceLocalizer.AppContext.Settings.SetGeneralSetting("RealTimeSearch", New CalneZa.JalroTec(Boolean.TrueString))
             EditorSession.ProjectContext.UpdateList = True
             s = NewName.Text
             ' Turning live search on refreshes the list at once with the current text.
             Me.AggiornaListaVariabili(s, False)
         Else
-            ResourceLocalizer.AppContext.Settings.SetGeneralSetting("RealTimeSearch", New GallaNor.JalroTec(Boolean.FalseString))
+            ResourceLocalizer.AppContext.Settings.SetGeneralSetting("RealTimeSearch", New CalneZa.JalroTec(Boolean.FalseString))
             EditorSession.ProjectContext.UpdateList = False
         End If
     End Sub

@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 Imports DorroLio.Ottimizzazioni
-Imports GallaNor
+Imports CalneZa
 Imports DorroLio
 Imports GallaNor.FileFolderModule
 
@@ -347,7 +347,7 @@ ActualDeviceEdited, ActualPURText,
             CurrentTableGrid.Enabled = True
             CurrentTableGrid.Visible = True
 
-            GallaNor.FormAndControlModule.CorreggiRappresentazioneVerticalScrollBarDataGridView(CurrentTableGrid)
+            CalneZa.FormAndControlModule.CorreggiRappresentazioneVerticalScrollBarDataGridView(CurrentTableGrid)
 
             AggiornaColoriRighe()
 

@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 Imports SessionHelpers
 Imports AppState
 Imports AppLifecycle

@@ -1,5 +1,5 @@
-Imports GallaNor.BriraLix
-Imports GallaNor.StringModule
+Imports CalneZa.BriraLix
+Imports CalneZa.StringModule
 Imports System.Text
 
 Namespace Licensing

@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 Imports ECTSCLibrary2
 Imports DorroLio
 Imports Arction.WinForms.Charting

@@ -3,9 +3,9 @@ Imports System.IO
 Imports GallaNor.ECTLoggerModule
 Imports GallaNor.FolderModule
 Imports GallaNor.AnomalyModule
-Imports GallaNor.StringModule
-Imports GallaNor.TimeModule
-Imports GallaNor.BriraLix
+Imports CalneZa.StringModule
+Imports CalneZa.TimeModule
+Imports CalneZa.BriraLix
 Imports DorroLio.ZenbeDor
 Imports TZ6R1l0qAmihYoLpwww2
 Imports wRIFTp0IwkHmr7fZVdm5
@@ -359,7 +359,7 @@ Partial Friend Class DNMjBoOvt9HHWLdyVEte
 
             ' Both sides go through the same parse, so only the resulting numbers are compared,
             ' not the raw text. Blue marks a value that differs from the stored one.
-            If GallaNor.StringModule.ValTollerante_EsaDecSeparatori(ChannelGlobalDS.Tables("PrgProgrammerHeader").Rows(0)("KernelID")) = GallaNor.StringModule.ValTollerante_EsaDecSeparatori(KernelIdBox.Text) Then
+            If CalneZa.StringModule.ValTollerante_EsaDecSeparatori(ChannelGlobalDS.Tables("PrgProgrammerHeader").Rows(0)("KernelID")) = CalneZa.StringModule.ValTollerante_EsaDecSeparatori(KernelIdBox.Text) Then
                 KernelIdBox.ForeColor = Color.Black
             Else
                 KernelIdBox.ForeColor = Color.Blue
@@ -382,8 +382,8 @@ Partial Friend Class DNMjBoOvt9HHWLdyVEte
     End Sub
 
     Public Sub KernelIdBox_Save()
-        Dim _tempDoubleOriginal As Double = GallaNor.StringModule.ValTollerante_EsaDecSeparatori(ChannelGlobalDS.Tables("PrgProgrammerHeader").Rows(0)("KernelID"))
-        Dim _tempDoubleText As Double = GallaNor.StringModule.ValTollerante_EsaDecSeparatori(KernelIdBox.Text)
+        Dim _tempDoubleOriginal As Double = CalneZa.StringModule.ValTollerante_EsaDecSeparatori(ChannelGlobalDS.Tables("PrgProgrammerHeader").Rows(0)("KernelID"))
+        Dim _tempDoubleText As Double = CalneZa.StringModule.ValTollerante_EsaDecSeparatori(KernelIdBox.Text)
         Dim QuantiSonoLeEtichettechecON As Boolean
         ' Nothing is written when the parsed numbers are equal, or when a red back colour is set
         ' on the box.
@@ -391,7 +391,7 @@ Partial Friend Class DNMjBoOvt9HHWLdyVEte
             If KernelIdBox.BackColor = Color.Red Then
 
             Else
-                ChannelGlobalDS.Tables("PrgProgrammerHeader").Rows(0)("KernelID") = GallaNor.StringModule.ValTollerante_EsaDecSeparatori(KernelIdBox.Text)
+                ChannelGlobalDS.Tables("PrgProgrammerHeader").Rows(0)("KernelID") = CalneZa.StringModule.ValTollerante_EsaDecSeparatori(KernelIdBox.Text)
 
                 ReOrderTheTables(CurrentSpecificSourceTabCanIndex, QuantiSonoLeEtichettechecON)
                 ValidazioneAutomatica()

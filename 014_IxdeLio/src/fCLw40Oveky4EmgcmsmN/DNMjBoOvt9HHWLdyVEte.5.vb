@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 Imports TZ6R1l0qAmihYoLpwww2
 Imports wRIFTp0IwkHmr7fZVdm5
 Imports dBvjLF0q4XkIe2doe28D

@@ -7,8 +7,8 @@ Imports System.Data.SqlClient
 Imports System.Threading.Thread
 Imports RemoteDeviceManagementInterface.clsDevice_Management_Interface
 Imports RemoteDeviceManagementStartStop
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.StringModule
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.StringModule
 Imports IxdeLio
 Imports wRIFTp0IwkHmr7fZVdm5
 Imports q1gJyK00PWjgb7o8FjR0

@@ -40,29 +40,29 @@ Partial Class DNMjBoOvt9HHWLdyVEte
             If IsCanExtendedKerFrame Then
                 AskBaseCanId_ECU_Kernel_String = "0x3FFFF"
                 AskBaseCanId_ECU_Kernel_String_Splitted = New String() {}
-                AskBaseCanId_ECU_Kernel_Int = CInt(GallaNor.StringModule.ValTollerante_EsaDecSeparatori((AskBaseCanId_ECU_Kernel_String), False))
-                AskBaseCanId_ECU_App_Int = CInt(GallaNor.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_App.Text), False))
+                AskBaseCanId_ECU_Kernel_Int = CInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori((AskBaseCanId_ECU_Kernel_String), False))
+                AskBaseCanId_ECU_App_Int = CInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_App.Text), False))
 
                 wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables("CAN_Id").Rows(0)("Kernel_Extended_CAN_Id_Flag") = IsCanExtendedKerFrame
                 AskBaseCanId_Extended_Int = CanIDEsaEstesoPossibile_Int << 11
 
-                AskBaseCanId_Kernel_Int = CInt(GallaNor.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_Kernel.Text), False)) Or AskBaseCanId_Extended_Int
+                AskBaseCanId_Kernel_Int = CInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_Kernel.Text), False)) Or AskBaseCanId_Extended_Int
                 ' Hex gives uppercase digits without leading zeros, so 2016 becomes 0x7E0.
                 CanIDBaseToEcu_Kernel.Text = "0x" & Hex(AskBaseCanId_Kernel_Int)
                 q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_ToECU, CanIDBaseToEcu_Kernel.Text)
 
-                AskBaseCanId_Kernel_Int = CInt(GallaNor.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToPC_Kernel.Text), False)) Or AskBaseCanId_Extended_Int
+                AskBaseCanId_Kernel_Int = CInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToPC_Kernel.Text), False)) Or AskBaseCanId_Extended_Int
                 CanIDBaseToPC_Kernel.Text = "0x" & Hex(AskBaseCanId_Kernel_Int)
                 q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_FromECU, CanIDBaseToPC_Kernel.Text)
             Else
                 wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables("CAN_Id").Rows(0)("Kernel_Extended_CAN_Id_Flag") = IsCanExtendedKerFrame
                 ' Switching to standard keeps only the low 11 bits. For example, 0x18DA10F1 And
                 ' &H7FF gives 0xF1, so the higher bits are dropped, not rejected.
-                Dim AskBaseCanId_Standard_Int As Integer = CInt(GallaNor.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_Kernel.Text), False)) And &H7FF
+                Dim AskBaseCanId_Standard_Int As Integer = CInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_Kernel.Text), False)) And &H7FF
                 CanIDBaseToEcu_Kernel.Text = "0x" & Hex(AskBaseCanId_Standard_Int)
                 q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_ToECU, CanIDBaseToEcu_Kernel.Text)
 
-                AskBaseCanId_Standard_Int = CInt(GallaNor.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToPC_Kernel.Text), False)) And &H7FF
+                AskBaseCanId_Standard_Int = CInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToPC_Kernel.Text), False)) And &H7FF
                 CanIDBaseToPC_Kernel.Text = "0x" & Hex(AskBaseCanId_Standard_Int)
                 q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_FromECU, CanIDBaseToPC_Kernel.Text)
             End If
@@ -260,7 +260,7 @@ Partial Class DNMjBoOvt9HHWLdyVEte
 
                 ' Blue text marks a value that differs from the stored one. Parsed numbers are
                 ' compared, not the raw strings.
-                If GallaNor.StringModule.ValTollerante_EsaDecSeparatori(q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.adV0G7loABA(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_ToECU), False) <> GallaNor.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_Kernel.Text), False) Then
+                If CalneZa.StringModule.ValTollerante_EsaDecSeparatori(q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.adV0G7loABA(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_ToECU), False) <> CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_Kernel.Text), False) Then
                     CanIDBaseToEcu_Kernel.ForeColor = Drawing.Color.Blue
                 Else
                     CanIDBaseToEcu_Kernel.ForeColor = Drawing.Color.Black
@@ -270,13 +270,13 @@ Partial Class DNMjBoOvt9HHWLdyVEte
                 ' IsVal starts True, so text that fails ValidEsa0x is not rejected in this block.
                 ' The final colour check tests ValidEsa0x again and marks that text red.
                 IsVal = True
-                If GallaNor.StringModule.ValidEsa0x(EsaString) Then
+                If CalneZa.StringModule.ValidEsa0x(EsaString) Then
                     ' Ten characters allow 0x plus eight hex digits, for example 0x1FFFFFFF.
                     If Len(EsaString) > 10 Then
                         IsVal = False
 
                     Else
-                        CanIDEsaEstesoPossibile_Int = CInt(GallaNor.StringModule.ValEsa(EsaString))
+                        CanIDEsaEstesoPossibile_Int = CInt(CalneZa.StringModule.ValEsa(EsaString))
                         ' Zero is never accepted as an ID.
                         IsVal = CanIDEsaEstesoPossibile_Int > 0
 
@@ -285,7 +285,7 @@ Partial Class DNMjBoOvt9HHWLdyVEte
                             ' width decides which range check applies below.
                             CanIDBaseToEcu_Kernel_IdxByteOthers = 11
                             If wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.Kr90Oyc5l0T(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ).Kernel_Extended_CAN_Id_Flag Then
-                                GallaNor.EvneZa.EstrapolaDatiDaIdEstesoSingolo(CanIDEsaEstesoPossibile_Int, CanIDBaseToEcu_Kernel_BaseId_Int, EiMOtTj2YsP)
+                                CalneZa.EvneZa.EstrapolaDatiDaIdEstesoSingolo(CanIDEsaEstesoPossibile_Int, CanIDBaseToEcu_Kernel_BaseId_Int, EiMOtTj2YsP)
                                 ' An extended CAN identifier is an 11-bit base plus an 18-bit
                                 ' extension, and 262143 (0x3FFFF) is the largest 18-bit value.
                                 IsVal = EiMOtTj2YsP <= 262143
@@ -325,11 +325,11 @@ Partial Class DNMjBoOvt9HHWLdyVEte
                     IsVal = False
                 End If
 
-                If GallaNor.StringModule.ValidEsa0x(CanIDBaseToEcu_Kernel.Text) And IsVal Then
+                If CalneZa.StringModule.ValidEsa0x(CanIDBaseToEcu_Kernel.Text) And IsVal Then
                     Try
                         CanIDBaseToEcu_Kernel.BackColor = Drawing.Color.White
                     Catch ex As Exception
-                        GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                        CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                         CanIDBaseToEcu_Kernel.BackColor = Drawing.Color.Red
                     End Try
 
@@ -340,7 +340,7 @@ Partial Class DNMjBoOvt9HHWLdyVEte
                 End If
             Case "K-LINE"
 
-                If GallaNor.StringModule.ValTollerante_EsaDecSeparatori(q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.adV0G7loABA(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_ToECU), False) <> GallaNor.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_Kernel.Text), False) Then
+                If CalneZa.StringModule.ValTollerante_EsaDecSeparatori(q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.adV0G7loABA(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_ToECU), False) <> CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_Kernel.Text), False) Then
                     CanIDBaseToEcu_Kernel.ForeColor = Drawing.Color.Blue
                 Else
                     CanIDBaseToEcu_Kernel.ForeColor = Drawing.Color.Black
@@ -349,7 +349,7 @@ Partial Class DNMjBoOvt9HHWLdyVEte
                 Dim IsVal As Boolean
                 EsaString = CanIDBaseToEcu_Kernel.Text
                 IsVal = True
-                If GallaNor.StringModule.ValidEsa0x(EsaString) Then
+                If CalneZa.StringModule.ValidEsa0x(EsaString) Then
                     ' Four characters allow 0x plus two hex digits, which matches the 1 to 255
                     ' range below.
                     If Len(EsaString) > 4 Then
@@ -357,7 +357,7 @@ Partial Class DNMjBoOvt9HHWLdyVEte
 
                     Else
                         Dim CanIDBaseToEcu_AppK As Integer
-                        CanIDBaseToEcu_AppK = CInt(GallaNor.StringModule.ValEsa(EsaString))
+                        CanIDBaseToEcu_AppK = CInt(CalneZa.StringModule.ValEsa(EsaString))
                         ' Zero is rejected; one-byte addresses from 1 to 255 are accepted.
                         IsVal = (CanIDBaseToEcu_AppK > 0 And CanIDBaseToEcu_AppK <= 255)
                     End If
@@ -371,7 +371,7 @@ Partial Class DNMjBoOvt9HHWLdyVEte
                     IsVal = False
                 End If
 
-                If GallaNor.StringModule.ValidEsa0x(CanIDBaseToEcu_Kernel.Text) And IsVal Then
+                If CalneZa.StringModule.ValidEsa0x(CanIDBaseToEcu_Kernel.Text) And IsVal Then
                     CanIDBaseToEcu_Kernel.BackColor = Drawing.Color.White
 
                 Else

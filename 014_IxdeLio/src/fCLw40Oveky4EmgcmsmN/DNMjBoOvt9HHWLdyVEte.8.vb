@@ -1,6 +1,6 @@
-Imports GallaNor
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.StringModule
+Imports CalneZa
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.StringModule
 Imports ECTSCLibrary2.Data
 
 Namespace fCLw40Oveky4EmgcmsmN
@@ -143,7 +143,7 @@ Namespace fCLw40Oveky4EmgcmsmN
             Dim ELFFileInexistentOrNotReadable0 As Boolean
             Dim sFileELF_Kernel As String
             sFileELF_Kernel = GetELFName(d)
-            If GallaNor.BriraLix.ELFExists(sFileELF_Kernel, d, ELFFileInexistentOrNotReadable0, ECT_APPLICATIONPATH) Then
+            If CalneZa.BriraLix.ELFExists(sFileELF_Kernel, d, ELFFileInexistentOrNotReadable0, ECT_APPLICATIONPATH) Then
                 ' A positive difference means the file on disk is newer than the date returned by
                 ' GetELFName.
                 If DateDiff(DateInterval.Second, d, FileDateTime(sFileELF_Kernel)) > 0 Then MustSetELFKernelFlag = True

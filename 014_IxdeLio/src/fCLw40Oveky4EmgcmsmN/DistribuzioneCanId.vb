@@ -1,10 +1,10 @@
 Imports System.Drawing.Color
 Imports System.Math
 Imports System.Windows.Forms.Form
-Imports GallaNor.StringModule
-Imports GallaNor.EvneZa
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.StringModule.TypedPrivateEncodings
+Imports CalneZa.StringModule
+Imports CalneZa.EvneZa
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.StringModule.TypedPrivateEncodings
 
 Namespace fCLw40Oveky4EmgcmsmN
 Partial Friend Class DistribuzioneCanId

@@ -6,7 +6,7 @@ Imports Arction.WinForms.Charting
 Imports Arction.WinForms.Charting.SeriesXY
 Imports System.IO
 Imports System.ComponentModel
-Imports GallaNor
+Imports CalneZa
 Imports DorroLio
 Imports EditorGlobals
 Imports DevClientUtility
@@ -68,7 +68,7 @@ Partial Class frmDeviceEditor
 
         ' The progress form is shown for the whole load and advanced at 22, 24, 27 and 100 out of
         ' 100.
-        Dim EF As New GallaNor.BarForm("")
+        Dim EF As New CalneZa.BarForm("")
 
         EF.Show()
 
@@ -242,7 +242,7 @@ Partial Class frmDeviceEditor
         ' The protocol tooltip is built from info.xml in the folder of the file recorded in the
         ' registry. The default tooltip set above stays whenever the path is empty, either file is
         ' missing, or no text is collected.
-        Dim percorsoFILE As String = GallaNor.RegistryUtilityModule.GetPseudoProgrammerRegistryValue("FileName")
+        Dim percorsoFILE As String = CalneZa.RegistryUtilityModule.GetPseudoProgrammerRegistryValue("FileName")
 
         If percorsoFILE <> "" Then
             If File.Exists(percorsoFILE) = True Then

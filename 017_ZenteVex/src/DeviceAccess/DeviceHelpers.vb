@@ -21,13 +21,13 @@ Module DeviceHelpers
         Dim CNT As Int16
 
         Dim VersioneArray_letti As Byte()
-        Dim Dati_Elem As GallaNor.AddressS
+        Dim Dati_Elem As CalneZa.AddressS
         Dim Esito_Lettura As Boolean
 
         Dim ERR_tabella_diversa As Boolean
 
         VersioneArray_letti = New Byte() {}
-        Dati_Elem = New GallaNor.AddressS()
+        Dati_Elem = New CalneZa.AddressS()
 
         Letto = PriteVia.StartupModule.DeviceList(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(JalriRia.MainFormController._isDeviceMode, Nome_Dispositivo, False, True).IsOK
 
@@ -55,7 +55,7 @@ Module DeviceHelpers
                 Else
                     ' If the loop gives up, entries not yet read stay zero and still go through
                     ' the checksum test below.
-                    GallaNor.TimeModule.msPause(500)
+                    CalneZa.TimeModule.msPause(500)
                     CNT = CNT + 1
                     If CNT > 10 Then
                         Exit While
@@ -155,7 +155,7 @@ Module DeviceHelpers
         Dim Percorso_File As String
         Dim Nome_Dispositivo As String
         Dim Letto_XML As Boolean
-        Dim Indirizzo_Tabella As GallaNor.AddressS
+        Dim Indirizzo_Tabella As CalneZa.AddressS
         Dim Dati_Dispositivo As DataSet
         Dim Multi_Dispositivo As Boolean
 
@@ -165,7 +165,7 @@ Module DeviceHelpers
         Else
             Percorso_File = PriteVia.StartupModule.SharedData.GetDeviceFileFullPathWithMultiDeviceIDIFRequired(Griglia_Dispositivi, Griglia_Dispositivi.SelectedRows(0).Index)
             Nome_Dispositivo = ""
-            Indirizzo_Tabella = New GallaNor.AddressS()
+            Indirizzo_Tabella = New CalneZa.AddressS()
             Indirizzo_Tabella.Initialize()
             Dati_Dispositivo = New DataSet()
 

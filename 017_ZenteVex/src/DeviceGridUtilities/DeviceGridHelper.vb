@@ -1,10 +1,10 @@
 Imports TalvaLor.SyneBex
 Imports DorroLio
-Imports GallaNor.EvneZa
+Imports CalneZa.EvneZa
 Imports RemoteDeviceManagementInterface
 Imports DorroLio.EvmeLor
-Imports GallaNor.CommonModuleAC
-Imports GallaNor
+Imports CalneZa.CommonModuleAC
+Imports CalneZa
 Imports PriteVia
 Imports ApplicationContext
 Imports ControlHelper

@@ -117,7 +117,7 @@ Module GridHelpers
     ''' Returns True only when exactly one row matches. With no match or with duplicates, od is left
     ''' untouched.
     ''' </summary>
-    Public Function LoadCalibrationOffsets(ByVal ds As DataSet, ByVal codice As String, ByRef od As GallaNor.OggettoDescrittoreClass) As Boolean
+    Public Function LoadCalibrationOffsets(ByVal ds As DataSet, ByVal codice As String, ByRef od As CalneZa.OggettoDescrittoreClass) As Boolean
         'restituisce 0 se cè un errore sul file di descrizione
         Dim res As Boolean = False
 
@@ -137,7 +137,7 @@ Module GridHelpers
     ''' <summary>
     ''' Same lookup for Type=10 rows, which also carry SubType.
     ''' </summary>
-    Public Function LoadCalibrationOffsetsWithSubType(ByVal ds As DataSet, ByVal codice As String, ByRef od As GallaNor.OggettoDescrittoreClass) As Boolean
+    Public Function LoadCalibrationOffsetsWithSubType(ByVal ds As DataSet, ByVal codice As String, ByRef od As CalneZa.OggettoDescrittoreClass) As Boolean
         'restituisce 0 se cè un errore sul file di descrizione
         Dim res As Boolean = False
 
@@ -158,7 +158,7 @@ Module GridHelpers
     End Function
 
     Public Function GetMainMenuItem(ByVal p1 As String, ByVal p2 As String, Optional ByVal info As String() = Nothing) As String
-        Return GallaNor.EvneZa.GetMenuItem(DataStore.MessageKeys.ResourceWordTable, p1, ApplicationState.ApplicationState.ModuleNameConst, p2, "", info, False)
+        Return CalneZa.EvneZa.GetMenuItem(DataStore.MessageKeys.ResourceWordTable, p1, ApplicationState.ApplicationState.ModuleNameConst, p2, "", info, False)
     End Function
 
     Public Sub RestoreSortSettings(ByVal moduleName As String, ByVal newSG As DataGridView, ByVal default_column As Integer)
@@ -176,7 +176,7 @@ Module GridHelpers
         Catch ex As Exception
             ' A blank or non-numeric stored value keeps the default column.
             newSortCol = default_column
-            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
         End Try
 
         newSortDir = 0
@@ -188,7 +188,7 @@ Module GridHelpers
         Catch ex As Exception
             ' The fallback 0 is ListSortDirection.Ascending.
             newSortDir = 0
-            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
         End Try
 
         ' An empty grid is not sorted. A stored column index beyond the current columns throws and
@@ -197,7 +197,7 @@ Module GridHelpers
             Try
                 newSG.Sort(newSG.Columns(newSortCol), CType(newSortDir, ListSortDirection))
             Catch ex As Exception
-                GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
             End Try
         End If
 
@@ -292,7 +292,7 @@ Module GridHelpers
         Dim extactive As String = System.IO.Path.GetExtension(pathname)
         ' Only the three X file types carry editable notes.
         If extactive = ".TABX" OrElse extactive = ".ECFX" OrElse extactive = ".LRNX" Then
-            If System.IO.File.Exists(GallaNor.EvneZa.GET_Directory_Installation_ECT("") & "\Bin\MelvaFen.exe") Then
+            If System.IO.File.Exists(CalneZa.EvneZa.GET_Directory_Installation_ECT("") & "\Bin\MelvaFen.exe") Then
                 ' DefaultButton2 makes No the default, so Enter does not start the edit.
                 Select Case MessageDisplay.MessageDisplay.DialogGeneric(AppResources.WindowRegistry.MainForms.frmMDI, DataStore.MessageKeys.ResourceWordTable, DataStore.MessageKeys.ErrorMessageTable, ApplicationState.ApplicationState.ModuleNameConst, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 230, Nothing)
                     Case MsgBoxResult.Yes
@@ -315,7 +315,7 @@ Module GridHelpers
                         If fn <> "" Then
                             Try
                                 File.WriteAllText(fn, oldtext)
-                                GallaNor.ProcessAndWindowModule.ExecProcess(GallaNor.EvneZa.GET_Directory_Installation_ECT("") & "\Bin\MelvaFen.exe", " /SLAVEMODE /HIDDENNAME """ & fn & """", True)
+                                CalneZa.ProcessAndWindowModule.ExecProcess(CalneZa.EvneZa.GET_Directory_Installation_ECT("") & "\Bin\MelvaFen.exe", " /SLAVEMODE /HIDDENNAME """ & fn & """", True)
 
                                 'lanciare processo
                                 Newtext = File.ReadAllText(fn)

@@ -183,7 +183,7 @@ ExitForLoop1:
         Dim txtAuxiliaryDevice As String = ""
         Dim dtsCdfx As System.Data.DataSet
         Dim arrParameters As String()
-        Dim arrKeyValuePairs As GallaNor.CommonModuleAC.KeyValue()
+        Dim arrKeyValuePairs As CalneZa.CommonModuleAC.KeyValue()
 
         ReDim arrKeyValuePairs(-1)
 
@@ -232,7 +232,7 @@ ExitForLoop1:
                 End If
 
             Catch ex As Exception 'Errore di validità XML
-                GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                 Return ErrorUnexpectedException
             End Try
 
@@ -246,7 +246,7 @@ ExitForLoop1:
             If dtsCdfx.Tables.Contains("Assignments") = False Then Return ErrorMissingAssignmentsTable
             If dtsCdfx.Tables.Contains("Instructions") = False Then Return ErrorMissingInstructionsTable
         Catch ex As Exception 'Errore di validità XML
-            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
             Return ErrorReadingDataSet
         End Try
 
@@ -259,11 +259,11 @@ ExitForLoop1:
             rowFile = dtsCdfx.Tables("Assignments").Rows(i)
             ' Split on an empty string yields one empty element, so arrParameters(0) exists for
             ' the single-value types below.
-            arrParameters = Split(GallaNor.StringModule.StringaNonNull(rowFile, "Parameters"), ",")
+            arrParameters = Split(CalneZa.StringModule.StringaNonNull(rowFile, "Parameters"), ",")
 
             Select Case CStr(rowFile("Type"))
                 Case "setFile"
-                    Dim ParamString As String = GallaNor.StringModule.StringaNonNull(rowFile, "Parameters").Trim
+                    Dim ParamString As String = CalneZa.StringModule.StringaNonNull(rowFile, "Parameters").Trim
                     If ParamString = "" Then
                         Continue For
                     End If
@@ -302,7 +302,7 @@ ExitForLoop1:
                             End Select
                         Next
                     Catch ex As Exception
-                        GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                        CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                         Return ErrorInvalidParameters
                     End Try
 
@@ -324,7 +324,7 @@ ExitForLoop1:
                     ' The format resets for each calibration row, but the file name is only
                     ' overwritten when the row has parameters.
                     intCalibrationFormat = 0
-                    Dim ParamString As String = GallaNor.StringModule.StringaNonNull(rowFile, "Parameters").Trim
+                    Dim ParamString As String = CalneZa.StringModule.StringaNonNull(rowFile, "Parameters").Trim
                     If ParamString <> "" Then
                         Dim ParamList() As String = Split(ParamString, ",")
                         If ParamList.Length > 0 Then
@@ -351,7 +351,7 @@ ExitForLoop1:
                                     End If
                                 Next
                             Catch ex As Exception
-                                GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                                CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                                 Return ErrorInvalidAddressParameters
                             End Try
                         End If
@@ -380,7 +380,7 @@ ExitForLoop1:
                     strMasterIDProVar = Trim(arrParameters(0))
 
                 Case "setEnvironmentVariables"
-                    Dim ParamString As String = GallaNor.StringModule.StringaNonNull(rowFile, "Parameters").Trim
+                    Dim ParamString As String = CalneZa.StringModule.StringaNonNull(rowFile, "Parameters").Trim
                     If ParamString = "" Then
                         Continue For
                     End If
@@ -461,7 +461,7 @@ ExitForLoop1:
         End If
 
         Dim intReturnCheckFile As Integer
-        GallaNor.MessageModule.SendDebugMessage(5, "Mem gp0")
+        CalneZa.MessageModule.SendDebugMessage(5, "Mem gp0")
 
 
         intReturnCheckFile = 0
@@ -501,7 +501,7 @@ ExitForLoop1:
         End If
 
 
-        GallaNor.MessageModule.SendDebugMessage(5, "Mem gp1")
+        CalneZa.MessageModule.SendDebugMessage(5, "Mem gp1")
         If intReturnCheckFile = 0 Then
             Return SuccessCode
         End If
@@ -514,7 +514,7 @@ ExitForLoop1:
     ''' Forwards the job to the programmer together with the current connection and programming
     ''' settings. tempFileCreated and checksumOK come back from it.
     ''' </summary>
-    Public Function ExecuteOmniProgram(ByVal ownerForm As System.Windows.Forms.Form, ByVal writeToDevice As Boolean, ByVal txtFilename As String, ByVal txtModuleEditor As String, ByVal lngAreaAddress As UInteger, ByVal txtFileOption As String, ByVal bytMCU As Byte, ByVal txtTempBinFile As String, ByVal txtCalibrationFileName As String, ByVal calibrationAreaAddress As Integer, ByVal calibrationFormat As Integer, ByVal txtTargetDevice As String, ByVal txtAuxiliaryDevice As String, ByVal instructions() As TalvaLor.Programming.Instruction, ByVal environmentVariables() As GallaNor.CommonModuleAC.KeyValue, ByVal masterIDType As Integer, ByVal baseAddress As String, ByVal targetSerialNumber As String, ByRef tempFileCreated As Boolean, ByRef checksumOK As Boolean) As Integer
+    Public Function ExecuteOmniProgram(ByVal ownerForm As System.Windows.Forms.Form, ByVal writeToDevice As Boolean, ByVal txtFilename As String, ByVal txtModuleEditor As String, ByVal lngAreaAddress As UInteger, ByVal txtFileOption As String, ByVal bytMCU As Byte, ByVal txtTempBinFile As String, ByVal txtCalibrationFileName As String, ByVal calibrationAreaAddress As Integer, ByVal calibrationFormat As Integer, ByVal txtTargetDevice As String, ByVal txtAuxiliaryDevice As String, ByVal instructions() As TalvaLor.Programming.Instruction, ByVal environmentVariables() As CalneZa.CommonModuleAC.KeyValue, ByVal masterIDType As Integer, ByVal baseAddress As String, ByVal targetSerialNumber As String, ByRef tempFileCreated As Boolean, ByRef checksumOK As Boolean) As Integer
 
         Dim functionReturnValue As Integer
 
@@ -541,7 +541,7 @@ ExitForLoop1:
             Return False
         End If
 
-        GallaNor.FileModule.dividi_nome_file(txtCalibrationFile, txtPath, txtFileName, txtShortExtension)
+        CalneZa.FileModule.dividi_nome_file(txtCalibrationFile, txtPath, txtFileName, txtShortExtension)
 
         Dim devicenameAlter_txtArray As String = ApplicationState.ApplicationState.SharedData.GetDevice_PathAndCompleteName(intDeviceIndex)
 
@@ -583,7 +583,7 @@ ExitForLoop1:
                 objCalibration.ECTCommObj = ApplicationState.ApplicationState.Connections(0).ECTCommObj
                 ' The device name and encryption flag just read configure the CDFX conversion.
                 objCalibration.Base.Devicename = Currently_Encrypted_Device_txtName
-                objCalibration.Base.IndirizzoAssolutoInizioTabSelezionata = New GallaNor.AddressS
+                objCalibration.Base.IndirizzoAssolutoInizioTabSelezionata = New CalneZa.AddressS
                 objCalibration.Base.TabelType = 0
                 objCalibration.Base.CurrentDeviceIsEncrypted = IsDeviceEncrypted
 
@@ -606,10 +606,10 @@ ExitForLoop1:
                 ' Other ASCII or XML tables are converted to base-0 binary, and a failure shows
                 ' message 208. A file that is neither is left as is: no temporary binary is
                 ' written and True is returned.
-                If GallaNor.ECTCalibrationMethods.CalibrationASCIIFormatOrXML(txtCalibrationFile) Then
+                If CalneZa.ECTCalibrationMethods.CalibrationASCIIFormatOrXML(txtCalibrationFile) Then
                     'L'originale è asci
                     'Converto b0 => binario
-                    If Not GallaNor.ECTCalibrationMethods.ConvertiTabellaInBinarioBase0(txtCalibrationFile, txtTempBinFile) Then
+                    If Not CalneZa.ECTCalibrationMethods.ConvertiTabellaInBinarioBase0(txtCalibrationFile, txtTempBinFile) Then
                         MessageDisplay.MessageDisplay.ShowMessage(AppResources.WindowRegistry.Forms.frmMDI, DataStore.MessageKeys.LanguageTable, DataStore.MessageKeys.MessageTable, ApplicationState.ApplicationState.CurrentLanguage, MsgBoxStyle.OkOnly, 208, Nothing)
 
                         Return False
@@ -638,7 +638,7 @@ ExitForLoop1:
         ' offered.
         If ResolveSRecordAddressRange(intDeviceIndex, intCalibrationType, (intCalibrationFormat + 1), iBaseAddress, intFileSize, startAddress, endAddress, FillByte, skip_crcMatrix_check) Then
             Dim intResult As Integer = 0
-            intResult = GallaNor.ECTCalibrationMethods.ConvertiDaSrecord(txtSRecordFile, arrBinary, txtErrorMessage, startAddress, endAddress)
+            intResult = CalneZa.ECTCalibrationMethods.ConvertiDaSrecord(txtSRecordFile, arrBinary, txtErrorMessage, startAddress, endAddress)
             If intResult <> 0 Then
                 Dim Message() As String = {txtErrorMessage}
                 MessageDisplay.MessageDisplay.ShowMessage(AppResources.WindowRegistry.Forms.frmMDI, DataStore.MessageKeys.LanguageTable, DataStore.MessageKeys.MessageTable, ApplicationState.ApplicationState.CurrentLanguage, MsgBoxStyle.Critical, 225, Message)
@@ -707,7 +707,7 @@ ExitForLoop1:
                 GoTo end_and_exit
             End If
 
-            Dim asour As GallaNor.AddressS
+            Dim asour As CalneZa.AddressS
             Dim sur_maxSize As ULong
 
             For i = 0 To objDataRows.Length - 1
@@ -718,14 +718,14 @@ ExitForLoop1:
 
 
                     asour = ApplicationState.ApplicationState.Connections(0).ECTCommObj.Get_XA_AMMStartAddress(AddressSourceType.FromMemoryMap, curr_devicename_txtArray, objDataRows(i), "SRecordStartAddress")
-                    Dim sur_maxSize_txt As String = GallaNor.StringModule.StringaNonNull(objDataRows(i), "SRecordMaxSize")
-                    Dim sur_fill_txt As String = GallaNor.StringModule.StringaNonNull(objDataRows(i), "SRecordFill")
+                    Dim sur_maxSize_txt As String = CalneZa.StringModule.StringaNonNull(objDataRows(i), "SRecordMaxSize")
+                    Dim sur_fill_txt As String = CalneZa.StringModule.StringaNonNull(objDataRows(i), "SRecordFill")
                     ' Any considered row with an unreadable start, an empty size or fill text, or
                     ' size 0 aborts the whole lookup with False rather than skipping that row.
                     ' startAddress and endAddress may already hold that row's values.
                     If asour.IsOK And sur_maxSize_txt <> "" And sur_fill_txt <> "" Then
                         startAddress = asour.ReadOnlyAddressValue()
-                        sur_maxSize = GallaNor.StringModule.ValTollerante_EsaDecSeparatori(sur_maxSize_txt, False)
+                        sur_maxSize = CalneZa.StringModule.ValTollerante_EsaDecSeparatori(sur_maxSize_txt, False)
                         If startAddress >= 0 And sur_maxSize > 0 Then
                             ' The end is inclusive: start 0x8000 with max size 0x4000 gives end
                             ' 0xBFFF.
@@ -771,12 +771,12 @@ ExitForLoop1:
                 startAddress = srecordAreaList.Item(0).StartAddress
                 endAddress = srecordAreaList.Item(0).EndAddress
 
-                fillByte = GallaNor.StringModule.ValTollerante_EsaDecSeparatori(srecordAreaList.Item(0).FillByte, False)
+                fillByte = CalneZa.StringModule.ValTollerante_EsaDecSeparatori(srecordAreaList.Item(0).FillByte, False)
                 bResult = True
             ElseIf srecordAreaList.Count() > 1 Then
 
-                Dim objForm As New GallaNor.frmListaStringhePlain
-                Call GallaNor.EvneZa.Carico_lingua_form(DataStore.MessageKeys.LanguageTable, ApplicationState.ApplicationState.CurrentLanguage, objForm, "frmListaStringhePlain", False)
+                Dim objForm As New CalneZa.frmListaStringhePlain
+                Call CalneZa.EvneZa.Carico_lingua_form(DataStore.MessageKeys.LanguageTable, ApplicationState.ApplicationState.CurrentLanguage, objForm, "frmListaStringhePlain", False)
 
                 'recupero richiesta di calibrazione
                 objForm.SearchVisible = False
@@ -786,11 +786,11 @@ ExitForLoop1:
                 objForm.My_List = New System.Data.DataTable
                 objForm.My_Rowfilter = ""
 
-                objForm.My_List.Columns.Add(GallaNor.CommonModuleAC.AggiungiCampo("ID", GallaNor.CommonModuleAC.TyDataColumn.IntType, Nothing))
-                objForm.My_List.Columns.Add(GallaNor.CommonModuleAC.AggiungiCampo("Start", GallaNor.CommonModuleAC.TyDataColumn.StringType, Nothing))
-                objForm.My_List.Columns.Add(GallaNor.CommonModuleAC.AggiungiCampo("End", GallaNor.CommonModuleAC.TyDataColumn.StringType, Nothing))
-                objForm.My_List.Columns.Add(GallaNor.CommonModuleAC.AggiungiCampo("Source", GallaNor.CommonModuleAC.TyDataColumn.StringType, Nothing))
-                objForm.My_List.Columns.Add(GallaNor.CommonModuleAC.AggiungiCampo("FillByte", GallaNor.CommonModuleAC.TyDataColumn.StringType, Nothing))
+                objForm.My_List.Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("ID", CalneZa.CommonModuleAC.TyDataColumn.IntType, Nothing))
+                objForm.My_List.Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("Start", CalneZa.CommonModuleAC.TyDataColumn.StringType, Nothing))
+                objForm.My_List.Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("End", CalneZa.CommonModuleAC.TyDataColumn.StringType, Nothing))
+                objForm.My_List.Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("Source", CalneZa.CommonModuleAC.TyDataColumn.StringType, Nothing))
+                objForm.My_List.Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("FillByte", CalneZa.CommonModuleAC.TyDataColumn.StringType, Nothing))
 
                 objForm.Text = DeviceGridUtilities.GridHelpers.GetMainMenuItem("frmListaIndirizziAreaSrecord", "SRECORDLIST_TITLE", Nothing)
 
@@ -837,9 +837,9 @@ ExitForLoop1:
                     objForm.Dispose()
                 Else
                     intSelectedAreaID = CInt(Val(objForm.My_Record(0).Item("ID")))
-                    startAddress = GallaNor.StringModule.ValTollerante_EsaDecSeparatori(CStr(objForm.My_Record(0).Item("Start")), False)
-                    endAddress = GallaNor.StringModule.ValTollerante_EsaDecSeparatori(CStr(objForm.My_Record(0).Item("End")), False)
-                    fillByte = GallaNor.StringModule.ValTollerante_EsaDecSeparatori(CStr(objForm.My_Record(0).Item("FillByte")), False)
+                    startAddress = CalneZa.StringModule.ValTollerante_EsaDecSeparatori(CStr(objForm.My_Record(0).Item("Start")), False)
+                    endAddress = CalneZa.StringModule.ValTollerante_EsaDecSeparatori(CStr(objForm.My_Record(0).Item("End")), False)
+                    fillByte = CalneZa.StringModule.ValTollerante_EsaDecSeparatori(CStr(objForm.My_Record(0).Item("FillByte")), False)
                     bResult = True
                     objForm.Dispose()
                 End If

@@ -1,8 +1,8 @@
-Imports GallaNor
-Imports GallaNor.StringModule
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.MessageModule
-Imports GallaNor.EvneZa
+Imports CalneZa
+Imports CalneZa.StringModule
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.MessageModule
+Imports CalneZa.EvneZa
 Imports TalvaLor
 Imports TalvaLor.DeviceProperties
 Imports TalvaLor.Programming

@@ -5,7 +5,7 @@ Imports DeviceGridUtilities
 Imports App.MenuNavigation
 Imports App.MemoryInterface
 Imports ApplicationContext
-Imports GallaNor
+Imports CalneZa
 Imports DorroLio
 Imports RemoteDeviceManagementInterface
 Imports ECTSCLibrary2

@@ -51,11 +51,11 @@ Module MainFormController
 
         ' The menu files must be loaded first, because the form language below is read from
         ' AppMenuFile.
-        GallaNor.EvneZa.CaricaFileMenu("ZenteVex", AppMenuFile)
-        GallaNor.EvneZa.CaricaFileMenu("MelsaVik", CommonMenuFile)
+        CalneZa.EvneZa.CaricaFileMenu("ZenteVex", AppMenuFile)
+        CalneZa.EvneZa.CaricaFileMenu("MelsaVik", CommonMenuFile)
 
         If Not SilentMode Then
-            GallaNor.EvneZa.Carico_lingua_form(AppMenuFile, LanguageCode, frmMDI, frmMDI.Name, False)
+            CalneZa.EvneZa.Carico_lingua_form(AppMenuFile, LanguageCode, frmMDI, frmMDI.Name, False)
         End If
 
         CommChannels(0).BRISATIXCommObj.InizializzaVariabiliComunicazioneParallela()
@@ -106,29 +106,29 @@ Module MainFormController
             MainMenuNotifier.StatusFlagTwo = False
             If (MainMenuNotifier.FlagEleven = True) Then
                 MainMenuNotifier.FlagEleven = False
-                GallaNor.FormAndControlModule.maximizeFormWithCeiling(System.Windows.Forms.Screen.FromControl(frmMDI), frmMDI, MainMenuNotifier.CounterOne)
+                CalneZa.FormAndControlModule.maximizeFormWithCeiling(System.Windows.Forms.Screen.FromControl(frmMDI), frmMDI, MainMenuNotifier.CounterOne)
             End If
         End If
         If (MainMenuNotifier.FlagThree = True) Then
             MainMenuNotifier.FlagThree = False
-            GallaNor.FormAndControlModule.TryTopAlignment(frmMDI, MainMenuNotifier.CounterTwo)
+            CalneZa.FormAndControlModule.TryTopAlignment(frmMDI, MainMenuNotifier.CounterTwo)
             ' After each alignment change, the page from the saved "CurrentPage" setting is
             ' exported again.
             App.MemoryInterface.MemoryInterfaceStore.ExportPage(SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, SettingsFilePath, "MemoryInterface", "CurrentPage", False))
         End If
         If (MainMenuNotifier.FlagFour = True) Then
             MainMenuNotifier.FlagFour = False
-            GallaNor.FormAndControlModule.TryLeftAlignment(frmMDI, MainMenuNotifier.CounterThree)
+            CalneZa.FormAndControlModule.TryLeftAlignment(frmMDI, MainMenuNotifier.CounterThree)
             App.MemoryInterface.MemoryInterfaceStore.ExportPage(SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, SettingsFilePath, "MemoryInterface", "CurrentPage", False))
         End If
         If (MainMenuNotifier.FlagFive = True) Then
             MainMenuNotifier.FlagFive = False
-            GallaNor.FormAndControlModule.TryHeightAlignment(frmMDI, MainMenuNotifier.CounterFour)
+            CalneZa.FormAndControlModule.TryHeightAlignment(frmMDI, MainMenuNotifier.CounterFour)
             App.MemoryInterface.MemoryInterfaceStore.ExportPage(SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, SettingsFilePath, "MemoryInterface", "CurrentPage", False))
         End If
         If (MainMenuNotifier.FlagSix = True) Then
             MainMenuNotifier.FlagSix = False
-            GallaNor.FormAndControlModule.TryWidthAlignment(frmMDI, MainMenuNotifier.CounterFive)
+            CalneZa.FormAndControlModule.TryWidthAlignment(frmMDI, MainMenuNotifier.CounterFive)
             App.MemoryInterface.MemoryInterfaceStore.ExportPage(SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, SettingsFilePath, "MemoryInterface", "CurrentPage", False))
         End If
 
@@ -151,11 +151,11 @@ Module MainFormController
                         ' Only a change between minimized and not minimized is applied. For
                         ' example, Normal to Maximized is ignored, while Minimized to Normal is
                         ' applied.
-                        If (frmMDI.WindowState = FormWindowState.Minimized And GallaNor.ProcessAndWindowModule.NumeroInWindowState(MainMenuNotifier.ShortValueTwo) <> FormWindowState.Minimized) Or (frmMDI.WindowState <> FormWindowState.Minimized And GallaNor.ProcessAndWindowModule.NumeroInWindowState(MainMenuNotifier.ShortValueTwo) = FormWindowState.Minimized) Then
-                            frmMDI.WindowState = GallaNor.ProcessAndWindowModule.NumeroInWindowState(MainMenuNotifier.ShortValueTwo)
+                        If (frmMDI.WindowState = FormWindowState.Minimized And CalneZa.ProcessAndWindowModule.NumeroInWindowState(MainMenuNotifier.ShortValueTwo) <> FormWindowState.Minimized) Or (frmMDI.WindowState <> FormWindowState.Minimized And CalneZa.ProcessAndWindowModule.NumeroInWindowState(MainMenuNotifier.ShortValueTwo) = FormWindowState.Minimized) Then
+                            frmMDI.WindowState = CalneZa.ProcessAndWindowModule.NumeroInWindowState(MainMenuNotifier.ShortValueTwo)
                         End If
                     Catch ex As Exception
-                        GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                        CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                     End Try
                 End If
             Else
@@ -169,10 +169,10 @@ Module MainFormController
                     ' (1000 by default). While FlagTen is set the check is skipped, because a
                     ' resume is pending.
                     If (My.Computer.Clock.TickCount - _lastCommCheckTime) > _commCheckTimeout Then
-                        GallaNor.CommonModuleAC.ValutoSeInibireStandBy()
+                        CalneZa.CommonModuleAC.ValutoSeInibireStandBy()
                         If Not MainMenuNotifier.FlagTen Then
                             If Not CommChannels(0).BRISATIXCommObj.SCO_IlClientEstConnessoAlServer(False) Then
-                                GallaNor.MessageModule.SendDebugMessage(5, "Unreacheable server - Closing communication")
+                                CalneZa.MessageModule.SendDebugMessage(5, "Unreacheable server - Closing communication")
                                 ConnectionServices.ConnectionManager.CloseCommunication()
                                 SetLineStatus(4)
                                 MenuNavigator.RefreshMenuState()
@@ -252,7 +252,7 @@ Module MainFormController
         'Recupero il tipo di lingua dal registro di windows
         Try
             ' If the registry read fails, language 0 is used.
-            DefaultLanguageId = GallaNor.RegistryUtilityModule.GetJalriRiaSettingRegistryValue(False, "Default Language", 0)
+            DefaultLanguageId = CalneZa.RegistryUtilityModule.GetJalriRiaSettingRegistryValue(False, "Default Language", 0)
         Catch
             DefaultLanguageId = 0
         End Try
@@ -666,7 +666,7 @@ Module MainFormController
         If (MainMenuNotifier.FlagTen) Then
             MainMenuNotifier.FlagTen = False
 
-            GallaNor.MessageModule.SendDebugMessage(5, "Resuming communication ...")
+            CalneZa.MessageModule.SendDebugMessage(5, "Resuming communication ...")
 
             DisconnectCommunication()
             ' Clears any queued connect or disconnect request, so the Select at the end of this
@@ -685,15 +685,15 @@ Module MainFormController
 
                 If ConnectToServer(True) = MsgBoxResult.Ok Then
                     If Not CommChannels(0).BRISATIXCommObj.SCO_IlClientEstConnessoAlServer(False) Then
-                        GallaNor.MessageModule.SendDebugMessage(5, "Unreacheable server ? ..")
+                        CalneZa.MessageModule.SendDebugMessage(5, "Unreacheable server ? ..")
                         DisconnectCommunication()
                     Else
-                        GallaNor.MessageModule.SendDebugMessage(5, "Communication successfully resumed: " & CStr(i))
+                        CalneZa.MessageModule.SendDebugMessage(5, "Communication successfully resumed: " & CStr(i))
                         Exit For
                     End If
                 End If
 
-                GallaNor.MessageModule.SendDebugMessage(5, "Unable to resume communication: " & CStr(i))
+                CalneZa.MessageModule.SendDebugMessage(5, "Unable to resume communication: " & CStr(i))
 
                 Thread.Sleep(1000)
 

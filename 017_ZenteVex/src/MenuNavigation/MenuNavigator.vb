@@ -1,6 +1,6 @@
 Imports ZenteVex
-Imports GallaNor.MessageModule
-Imports GallaNor.EvneZa
+Imports CalneZa.MessageModule
+Imports CalneZa.EvneZa
 
 
 Namespace MenuNavigation

@@ -56,7 +56,7 @@ Namespace My
             Loop
 
             ' Inizializzo la Form di About
-            StartupModule.AboutDialog = New GallaNor.AboutBox(My.Application.Info)
+            StartupModule.AboutDialog = New CalneZa.AboutBox(My.Application.Info)
 
             ' Setto la cartella di partenza...
             StartupModule.LastUsedPath = My.Application.Info.DirectoryPath
@@ -148,7 +148,7 @@ Namespace My
             OpenShellServices()
 
             ' Setto MessageAlert sulla form MDI
-            Call GallaNor.CommonModuleAC.Register_WM_ECTDN_x()
+            Call CalneZa.CommonModuleAC.Register_WM_ECTDN_x()
 
             _WindowMessaging = New ZenteVex.clsWindowMessaging
 
@@ -182,7 +182,7 @@ Namespace My
                     Try
                         System.IO.File.Delete(StartupModule.DeviceIdentifier)
                     Catch ex As Exception
-                        GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                        CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                         MsgBox(My.Application.Info.AssemblyName & " failed to handle (1) the temporary file " & vbCrLf & StartupModule.DeviceIdentifier, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Error")
                         Dim ExitCode As Integer = ProgrammingConstants.OperationAborted
                         Environment.Exit(ExitCode)
@@ -233,7 +233,7 @@ Namespace My
             If ExitCode = 0 Then
                 MyRes = ECTSCLibrary.Efinet.ResultEnumerator.Success
                 If MessageToOutput = "" Then
-                    MessageToOutput = GallaNor.FileModule.GetFileAndExt(strFileName)
+                    MessageToOutput = CalneZa.FileModule.GetFileAndExt(strFileName)
                 End If
             Else
                 MyRes = ECTSCLibrary.Efinet.ResultEnumerator.ErrorOccured
@@ -241,7 +241,7 @@ Namespace My
                     ' Str puts a leading space before a non-negative number. Str(7) gives " 7", so
                     ' the text reads "Error: 7 ...".
                     MessageToOutput = "Error:" & Str(ExitCode) & " " & GetErrorMessage(ExitCode) _
-                        & " " & GallaNor.FileModule.GetFileAndExt(strFileName)
+                        & " " & CalneZa.FileModule.GetFileAndExt(strFileName)
                 Else
                     MessageToOutput = "Error:" & Str(ExitCode) & " " & GetErrorMessage(ExitCode) & " " & MessageToOutput
                 End If

@@ -1,15 +1,15 @@
-Imports GallaNor.AboutBox
-Imports GallaNor.EvneZa
+Imports CalneZa.AboutBox
+Imports CalneZa.EvneZa
 Imports GallaNor.CommessaModule
-Imports GallaNor.MessageModule
+Imports CalneZa.MessageModule
 Imports GallaNor.ZipModule
-Imports GallaNor.FileModule
-Imports GallaNor.VersionModule
-Imports GallaNor.StringModule
-Imports GallaNor.BriraLix
+Imports CalneZa.FileModule
+Imports CalneZa.VersionModule
+Imports CalneZa.StringModule
+Imports CalneZa.BriraLix
 Imports TalvaLor.UnionListModule
 Imports System.Threading
-Imports GallaNor.RegistryUtilityModule
+Imports CalneZa.RegistryUtilityModule
 Imports DorroLio.EvmeLor
 Imports System.Data.OleDb
 Imports System.Data.Common
@@ -23,7 +23,7 @@ Module StartupModule
     ''' value.
     ''' </summary>
     Public KeyField As TalvaLor.Calibration.KeyFieldEnum
-    Public AboutDialog As GallaNor.AboutBox
+    Public AboutDialog As CalneZa.AboutBox
     Public SharedData As DorroLio.EvmeLor
     Public ServerNodes As List(Of TalvaLor.ECTServerNode)
     ''' <summary>
@@ -435,12 +435,12 @@ Module StartupModule
     Public Sub InitializeDongleCheck()
         'ECServer
         'verifica presenza di ecComServer
-        EcuComServerPresent = System.IO.File.Exists(GallaNor.RegistryUtilityModule.GetEcuComServerRegistryValue("FileName"))
+        EcuComServerPresent = System.IO.File.Exists(CalneZa.RegistryUtilityModule.GetEcuComServerRegistryValue("FileName"))
         ' IsDongleLibraryValid is only updated when the server file exists. Otherwise it keeps its
         ' previous value, which is False on the first call.
         If EcuComServerPresent Then
             ' Both exports must exist. `And` evaluates both checks even when the first one fails.
-            IsDongleLibraryValid = GallaNor.FileModule.FunctionExists_in_DLL("bingen.dll", "dongleIsConnected") And GallaNor.FileModule.FunctionExists_in_DLL("bingen.dll", "dongleContainKeys")
+            IsDongleLibraryValid = CalneZa.FileModule.FunctionExists_in_DLL("bingen.dll", "dongleIsConnected") And CalneZa.FileModule.FunctionExists_in_DLL("bingen.dll", "dongleContainKeys")
         End If
         DongleStartup.CommandFlags.DongleStatus = -1
         ' Set even when the server or the dongle library is missing. It marks that the check ran,
@@ -487,7 +487,7 @@ Module StartupModule
             MsgBox("Can't find 'ECServer TCP/IP'!" & vbCrLf & "Install ECServer TCP/IP application.", MsgBoxStyle.Critical, "Error")
             End
         Else
-            If VersioneMaggioreOUguale_Main(GallaNor.BriraLix.DeviceDatabaseEvolutionVersion(), New MyVersion With {.Major = 4, .Minor = 12, .Build = 0, .Revision = 0}) Then
+            If VersioneMaggioreOUguale_Main(CalneZa.BriraLix.DeviceDatabaseEvolutionVersion(), New MyVersion With {.Major = 4, .Minor = 12, .Build = 0, .Revision = 0}) Then
                 If Not FunctionExists_in_DLL("EcbClientDll.dll", "ecbObj_setCommIntefaceSettings") Then
                     MsgBox("This version of ECT requires the ECServer TCP/IP 2.7.0 or higher.", MsgBoxStyle.Critical, "Error")
                     End

@@ -1,9 +1,9 @@
 Imports System.IO
-Imports GallaNor
-Imports GallaNor.FormAndControlModule
-Imports GallaNor.ProcessAndWindowModule
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.EvneZa
+Imports CalneZa
+Imports CalneZa.FormAndControlModule
+Imports CalneZa.ProcessAndWindowModule
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.EvneZa
 Imports DorroLio
 Imports PriteVia
 Imports JalriRia

@@ -1,6 +1,7 @@
 Imports TalvaLor
 Imports DorroLio
-Imports GallaNor
+Imports CalneZa
+Imports EvneZa = CalneZa.EvneZa
 Imports RemoteDeviceManagementInterface
 Imports DiagnosticSession
 Imports PriteVia

@@ -11,7 +11,8 @@ Imports TalvaLor
 Imports DorroLio
 Imports JalriRia
 Imports PriteVia
-Imports GallaNor
+Imports CalneZa
+Imports EvneZa = CalneZa.EvneZa
 Imports MessageTexts
 
 Namespace ZenteVex

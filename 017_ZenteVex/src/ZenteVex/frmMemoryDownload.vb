@@ -1,7 +1,7 @@
 Imports DorroLio.EvmeLor
 Imports DorroLio.EFIDbModule
-Imports GallaNor
-Imports GallaNor.CommonModuleAC
+Imports CalneZa
+Imports CalneZa.CommonModuleAC
 Imports PriteVia
 Imports MessageTexts
 Imports DeviceGridUtilities

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Data.SqlClient
 Imports DevComponents.DotNetBar
 Imports System.Threading
-Imports GallaNor.CommonModuleAC
+Imports CalneZa.CommonModuleAC
 Imports RemoteDeviceManagementInterface
 Imports PriteVia
 Imports DeviceGridUtilities
@@ -74,7 +74,7 @@ Partial Public Class frmReceive
     Sub Load2(ByVal id_menu As String)
         ' Every setting this panel saves or loads is stored under this key, per user.
         _addressText = DorroLio.EFIDbModule.Trasforma_CallerName(id_menu)
-        GallaNor.EvneZa.Carico_lingua_form(DialogTexts.Form_language_ID, StartupModule.LanguageCode, Me, Me.Name, False)
+        CalneZa.EvneZa.Carico_lingua_form(DialogTexts.Form_language_ID, StartupModule.LanguageCode, Me, Me.Name, False)
         frmMDI.Title.Text = DeviceGridHelper.GetLocalizedMenuText("frmMainMenu", id_menu, Nothing)
         Gestione_frmReceive_inizializzazione()
         Me.InfoLabel.Text = DeviceGridHelper.GetLocalizedMenuText("ToolTip", "F5", Nothing)

@@ -19,11 +19,11 @@ Partial Public Class frmReceive
         Dim EnableCommunicationError As Boolean
         Dim EnableTelaiErrore As Boolean
         Dim LunghezzaTabella As Integer
-        Dim MyAddressBlockStart As New GallaNor.AddressS
+        Dim MyAddressBlockStart As New CalneZa.AddressS
         Dim MyrelativeOffset As Long
-        Dim MyAddressBlockStartIniziale As New GallaNor.AddressS
-        Dim MyAddressFirstCalibration As New GallaNor.AddressS
-        Dim MyaddressEnd As New GallaNor.AddressS
+        Dim MyAddressBlockStartIniziale As New CalneZa.AddressS
+        Dim MyAddressFirstCalibration As New CalneZa.AddressS
+        Dim MyaddressEnd As New CalneZa.AddressS
         Dim NomeFileCalibrazione As String = ""
         Dim ComSelezionata As String = ""
         Dim MyMapType As UInt64
@@ -129,13 +129,13 @@ Partial Public Class frmReceive
                 MyAddressBlockStartIniziale = StartupModule.ComTab(0).BRISATIXCommObj.Get_XA_AMMStartAddress(JalriRia.MainFormController._isDeviceMode, ComSelezionata, MycalibrRowArray(0), "XA_AMMStartAddress")
                 If MyAddressBlockStartIniziale.IsOK = False Then
                     'errore nella selezionata della tabella standard
-                    StartupModule.ComTab(0).BRISATIXCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, GallaNor.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_FirstCalibration_Address", StartupModule.LanguageCode, Nothing), False)
+                    StartupModule.ComTab(0).BRISATIXCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_FirstCalibration_Address", StartupModule.LanguageCode, Nothing), False)
                     MyadoDeviceDs.Dispose()
                     Exit Sub
                 End If
             End If
 
-            ReadableCalibration = StartupModule.ComTab(0).BRISATIXCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(MycalibrRowArray(0), ComSelezionata, GallaNor.EvneZa.ContenutoCampoStpp(MyString), CodiceDecimale <> "", MyAddressFirstCalibration)
+            ReadableCalibration = StartupModule.ComTab(0).BRISATIXCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(MycalibrRowArray(0), ComSelezionata, CalneZa.EvneZa.ContenutoCampoStpp(MyString), CodiceDecimale <> "", MyAddressFirstCalibration)
 
 
             Dim blnBinaryFormatEnable As Boolean = False
@@ -159,7 +159,7 @@ Partial Public Class frmReceive
 
             If StartupModule.ComTab(0).BRISATIXCommObj.GetLunghezzaTabella(JalriRia.MainFormController._isDeviceMode, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), ComSelezionata, "XA_AMMStartAddress", "XA_AMMStopAddress", "XAV_SizeValue", LunghezzaTabella) = False Then
                 'errore ricavo lunghezza
-                StartupModule.ComTab(0).BRISATIXCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, GallaNor.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_CalibrationSize", StartupModule.LanguageCode, Nothing), False)
+                StartupModule.ComTab(0).BRISATIXCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_CalibrationSize", StartupModule.LanguageCode, Nothing), False)
                 MyadoDeviceDs.Dispose()
                 Exit Sub
             End If
@@ -169,7 +169,7 @@ Partial Public Class frmReceive
                 ' allocation is reported with message 89 carrying the length.
                 ReDim MyArrayTableForReceive(LunghezzaTabella)
             Catch ex As Exception
-                GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                 Call ControlHelper.MessageBoxHelper.MyHandleError1000(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.ErrorsDatabase, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 89, {Trim(Str(LunghezzaTabella))})
                 MyadoDeviceDs.Dispose()
                 Exit Sub
@@ -189,7 +189,7 @@ Partial Public Class frmReceive
             If ReadableCalibration = True Then
                 'errore ricavo hiLwAddress parola di ascii dell'inizio della calibrazione
                 If MyAddressFirstCalibration.IsOK = False Then
-                    StartupModule.ComTab(0).BRISATIXCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, GallaNor.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_FirstCalibration_Address", StartupModule.LanguageCode, Nothing), False)
+                    StartupModule.ComTab(0).BRISATIXCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_FirstCalibration_Address", StartupModule.LanguageCode, Nothing), False)
                     MyadoDeviceDs.Dispose()
                     Exit Sub
                 End If
@@ -225,7 +225,7 @@ Partial Public Class frmReceive
                     ' aborts with the ReadableCalibration message.
                     If StartupModule.ComTab(0).BRISATIXCommObj.ApriMappa(ComSelezionata, CodiceDecimale, IndiceEffettivo, JalriRia.MainFormController._isDeviceMode) = False Then
                         'errore nel cambio di mappa cma22
-                        StartupModule.ComTab(0).BRISATIXCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, GallaNor.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_ReadableCalibration", StartupModule.LanguageCode, Nothing), False)
+                        StartupModule.ComTab(0).BRISATIXCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_ReadableCalibration", StartupModule.LanguageCode, Nothing), False)
                         MyadoDeviceDs.Dispose()
                         Exit Sub
                     End If
@@ -263,11 +263,11 @@ Partial Public Class frmReceive
                         MyPathFileMD5 = StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, Global.ApplicationContext.ConfigLocations.WorkingDir, "MD5ReferenceFile", "Directory", False)
 
                         ' Cancelling the dialog shows message 186.
-                        If GallaNor.DialogModule.ApriFile(AppForms.AppContext.MainFormContainer.frmMDI, FilesMD5, MessageTexts.DialogTexts.GetText("OPEN_COMPAREMD5_TITLE", "STANDARD_OPEN"), "", "MD5", MyPathFileMD5, "", False) Then
+                        If CalneZa.DialogModule.ApriFile(AppForms.AppContext.MainFormContainer.frmMDI, FilesMD5, MessageTexts.DialogTexts.GetText("OPEN_COMPAREMD5_TITLE", "STANDARD_OPEN"), "", "MD5", MyPathFileMD5, "", False) Then
 
                             Dim MyFileName As String = ""
                             Dim MyExt As String = ""
-                            GallaNor.FileModule.dividi_nome_file(FilesMD5(0), MyPathFileMD5, MyFileName, MyExt)
+                            CalneZa.FileModule.dividi_nome_file(FilesMD5(0), MyPathFileMD5, MyFileName, MyExt)
                             ' MyPathFileMD5 is stored as the MD5 reference directory for the next
                             ' dialog.
                             StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, Global.ApplicationContext.ConfigLocations.WorkingDir, "MD5ReferenceFile", "Directory", MyPathFileMD5, False, False)
@@ -290,8 +290,8 @@ Partial Public Class frmReceive
                             VerificaIlDescrittoreSelezionatoECU(MyadoDeviceDs, ComSelezionata, DeviceGridHelper.LastByteValue, MyIndiceTabella, MyaddressEnd, Trim(Me.DescriptorsList.Items(MyIndexDescrittore).ToString))
                         End If 'If MyIndexDescrittore >= 0 Then
 
-                        Dim MyDescrittore As New GallaNor.OggettoDescrittoreClass
-                        Dim MyCheckSumDescrittore As New GallaNor.OggettoDescrittoreClass
+                        Dim MyDescrittore As New CalneZa.OggettoDescrittoreClass
+                        Dim MyCheckSumDescrittore As New CalneZa.OggettoDescrittoreClass
                         ' The default is 1024 when no descriptor is chosen. With a descriptor it
                         ' becomes the descriptor length. The value goes to the file-name dialog
                         ' and must be above 0 for the header update.
@@ -315,7 +315,7 @@ Partial Public Class frmReceive
                             Dim NomeSoftware As String = ""
                             Dim VersioneSoftware As String = ""
                             Dim DataSoftware As String = ""
-                            GallaNor.BriraLix.IsolaPartiNomeTabella(MyIniName, NomeSoftware, VersioneSoftware, DataSoftware)
+                            CalneZa.BriraLix.IsolaPartiNomeTabella(MyIniName, NomeSoftware, VersioneSoftware, DataSoftware)
                             MyIniName = NomeSoftware
                         Else
                             MyIniName = ""
@@ -340,7 +340,7 @@ Partial Public Class frmReceive
                             ' .S28 gives 1 and .S37 gives 2, matching 16-, 24- and 32-bit
                             ' addresses. Any other extension leaves -1, so this block is skipped
                             ' and TipoRecordS stays 0.
-                            Dim MyEXTTable As String = UCase("." & GallaNor.FileModule.GetExtension(NomeFileCalibrazione))
+                            Dim MyEXTTable As String = UCase("." & CalneZa.FileModule.GetExtension(NomeFileCalibrazione))
                             Select Case MyEXTTable
                                 Case ".S19"  'mantis 2071
                                     lngLunghezzaEffettivaCalibrazione = 0
@@ -373,7 +373,7 @@ Partial Public Class frmReceive
                                     If StartupModule.NameAndDateChangeConfirmationEnabled = 1 Then
                                         ' No is the default button, so the header is left
                                         ' unchanged unless the user confirms.
-                                        AggiornaIntestazione = ControlHelper.MessageBoxHelper.MyHandleError1000(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.ErrorsDatabase, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.LanguageCode, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 91, {vbCrLf & GallaNor.FileModule.GetFileWithoutExt(NomeFileCalibrazione)}) = MsgBoxResult.Yes
+                                        AggiornaIntestazione = ControlHelper.MessageBoxHelper.MyHandleError1000(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.ErrorsDatabase, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.LanguageCode, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 91, {vbCrLf & CalneZa.FileModule.GetFileWithoutExt(NomeFileCalibrazione)}) = MsgBoxResult.Yes
                                     End If
                                     If AggiornaIntestazione Then
                                         Dim TMP_MacAddress As String = ""
@@ -381,7 +381,7 @@ Partial Public Class frmReceive
                                         Dim TMP_InitMappa As String = ""
                                         ' The header is rewritten in the buffer with the file name
                                         ' without its extension, before the first save.
-                                        Call GallaNor.BRISATIXCalibrationMethods.AggiornaIntestazioneBufferTabella(GallaNor.FileModule.GetFileWithoutExt(NomeFileCalibrazione), MyDescrittore.lunghezza_in_bytes.QByte, MyDescrittore.byte_inizio.QByte, Buffer, TMP_MacAddress, TMP_CambioMappa, TMP_InitMappa)
+                                        Call CalneZa.ECTCalibrationMethods.AggiornaIntestazioneBufferTabella(CalneZa.FileModule.GetFileWithoutExt(NomeFileCalibrazione), MyDescrittore.lunghezza_in_bytes.QByte, MyDescrittore.byte_inizio.QByte, Buffer, TMP_MacAddress, TMP_CambioMappa, TMP_InitMappa)
                                     End If
                                 Else
                                     AggiornaIntestazione = False
@@ -441,7 +441,7 @@ Partial Public Class frmReceive
                                     If intRisposta = MsgBoxResult.Yes Or intRisposta = MsgBoxResult.Ok Then
                                         NomeCampo = "XAV_OffsetTypeMapValue"
                                         StartupModule.ComTab(0).BRISATIXCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, MyaddressOffsetMap)
-                                        Dim MyAddressLearn As GallaNor.AddressS
+                                        Dim MyAddressLearn As CalneZa.AddressS
                                         Dim MyValoreLetto As UInt64 = MyMapType
                                         StartupModule.ComTab(0).BRISATIXCommObj.SCO_ReadDataCAN(JalriRia.MainFormController._isDeviceMode, ComSelezionata, MyaddressOffsetMap, 1, ReadDataLength, MyValoreLetto, BufferRicevuto)
                                         'mantis 2740
@@ -484,7 +484,7 @@ Partial Public Class frmReceive
                                             'errore e assumo i bit
                                             KnockLearningOffetChiamataSWNZ = 1
                                         End If
-                                        MyAddressLearn = New GallaNor.AddressS
+                                        MyAddressLearn = New CalneZa.AddressS
                                         StartupModule.ComTab(0).BRISATIXCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), "XA_LearnStartAddress", LearnStartAddress)
                                         MyAddressLearn.SetAddress(LearnStartAddress)
                                         EFFETTUARE_CORREZIONI_DI_LEARN(NomeFileCalibrazione, blnBinaryFormatEnable, TipoRecordS + 2, ComSelezionata, MyRomFilePath, Trim(Me.DescriptorsList.Items(MyIndexDescrittore).ToString), MyAddressBlockStart.ReadOnlyAddressValue, MyAddressLearn.ReadOnlyAddressValue, CInt(Val(ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1)("OffsetTInjLim"))), CInt(Val(ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1)("OffsetTInjLearn"))), CInt(Val(ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1)("NumBrkX"))), CInt(Val(ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1)("NumBrkY"))), numberOfBrkT, TinjMapValues, KnockNLMapValues, CpVersion, KnockLearningOffetChiamataSWBITS, KnockLearningOffetChiamataSWNZ, AggiornaIntestazione, Buffer)
@@ -560,7 +560,7 @@ Partial Public Class frmReceive
                                         ' arrays have the same length.
                                         Dim MemoryPositionCheckSum(UBound(MyDescrittoreCheckSum)) As Byte
 
-                                        Call GallaNor.BRISATIXCalibrationMethods.LeggiCheckSumBufferTabella(Buffer, MemoryPositionCheckSum, MyCheckSumDescrittore.lunghezza_in_bytes.QByte, MyCheckSumDescrittore.byte_inizio.QByte)
+                                        Call CalneZa.ECTCalibrationMethods.LeggiCheckSumBufferTabella(Buffer, MemoryPositionCheckSum, MyCheckSumDescrittore.lunghezza_in_bytes.QByte, MyCheckSumDescrittore.byte_inizio.QByte)
 
                                         If StartupModule.ComTab(0).BRISATIXCommObj.DevIDVAR(ComSelezionata).LSBMSB Then
                                         Else
@@ -577,7 +577,7 @@ Partial Public Class frmReceive
                                         ' the file exactly as it was first saved.
                                         Dim lEntrato As Boolean = NumericChekSum2 <> NumericChekSum
                                         If lEntrato Then
-                                            lEntrato = ControlHelper.MessageBoxHelper.MyHandleError1000(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.ErrorsDatabase, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.LanguageCode, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 92, {vbCrLf & GallaNor.FileModule.GetFileWithoutExt(NomeFileCalibrazione)}) = MsgBoxResult.Yes
+                                            lEntrato = ControlHelper.MessageBoxHelper.MyHandleError1000(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.ErrorsDatabase, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.LanguageCode, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 92, {vbCrLf & CalneZa.FileModule.GetFileWithoutExt(NomeFileCalibrazione)}) = MsgBoxResult.Yes
                                         End If
 
                                         If lEntrato Then
@@ -585,7 +585,7 @@ Partial Public Class frmReceive
                                             ' The corrected checksum is written into the buffer,
                                             ' and the buffer is saved again over the file saved
                                             ' earlier.
-                                            Call GallaNor.BRISATIXCalibrationMethods.AggiornaCheckSumBufferTabella(Buffer, MyDescrittoreCheckSum, MyCheckSumDescrittore.lunghezza_in_bytes.QByte, MyCheckSumDescrittore.byte_inizio.QByte)
+                                            Call CalneZa.ECTCalibrationMethods.AggiornaCheckSumBufferTabella(Buffer, MyDescrittoreCheckSum, MyCheckSumDescrittore.lunghezza_in_bytes.QByte, MyCheckSumDescrittore.byte_inizio.QByte)
 
                                             Dim MyDescrittore2 As String = ""
                                             If MyIndexDescrittore >= 0 Then MyDescrittore2 = Trim(Me.DescriptorsList.Items(MyIndexDescrittore).ToString)

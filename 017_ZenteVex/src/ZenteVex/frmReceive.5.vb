@@ -1,7 +1,7 @@
 Imports System.IO
 Imports TalvaLor
 Imports DorroLio
-Imports GallaNor
+Imports CalneZa
 Imports ECTSCLibrary
 Imports ECTSCLibrary2
 Imports RemoteDeviceManagementInterface
@@ -326,7 +326,7 @@ Partial Public Class frmReceive
         ' valid Windows file name and passes the character check against letters, digits, space,
         ' hyphen and underscore.
         Do
-            If GallaNor.DialogModule.SalvaFile(AppForms.AppContext.MainFormContainer.frmMDI, path, TitoloPerSave, NOME_IN_CENTRALINA, Estensione, Filtro, Dir1, False) = False Then
+            If CalneZa.DialogModule.SalvaFile(AppForms.AppContext.MainFormContainer.frmMDI, path, TitoloPerSave, NOME_IN_CENTRALINA, Estensione, Filtro, Dir1, False) = False Then
                 Return ""
             End If
 

@@ -10,7 +10,7 @@ Public Class frmResetDiagnostica
 
         OldComando2_tag = DorroLio.EFIDbModule.Trasforma_CallerName(id_menu)
 
-        GallaNor.EvneZa.Carico_lingua_form(MessageTexts.DialogTexts.lingua_termini_common, PriteVia.StartupModule.LanguageCode, Me, Me.Name, False)
+        CalneZa.EvneZa.Carico_lingua_form(MessageTexts.DialogTexts.lingua_termini_common, PriteVia.StartupModule.LanguageCode, Me, Me.Name, False)
 
         AppForms.AppContext.MainFormContainer.frmMDI.Title.Text = DeviceGridUtilities.DeviceGridHelper.GetLocalizedMenuText("frmMainMenu", id_menu, Nothing)
 
@@ -46,7 +46,7 @@ Public Class frmResetDiagnostica
         ' panel closed.
         DeviceProgramming.ProgrammingConstants.SelectDeviceRow(ListaDevice, OldComando2_tag, "Device")
 
-        GallaNor.FormAndControlModule.CorreggiRappresentazioneVerticalScrollBarDataGridView(ListaDevice)
+        CalneZa.FormAndControlModule.CorreggiRappresentazioneVerticalScrollBarDataGridView(ListaDevice)
         ListaDevice.Enabled = True 'QUESTO PROVOCA UN EVENTO
 
         Gestione_frmResetDiagnostica_aggiorna_settaggi()
@@ -173,9 +173,9 @@ Public Class frmResetDiagnostica
 
     Private Sub tmrRT_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyTimer.Tick
         ' F5 is polled on every tick and sets FlagSeven, except when CheckDev is set.
-        If Not GallaNor.CommonModuleAC.CheckDev Then
+        If Not CalneZa.CommonModuleAC.CheckDev Then
             If JalriRia.MainFormController.GetAsyncKeyState(Keys.F5) <> 0 Then
-                GallaNor.CommonModuleAC.SuperDebugPrint("F5 premuto")
+                CalneZa.CommonModuleAC.SuperDebugPrint("F5 premuto")
                 App.Notifications.MainMenuNotifier.FlagSeven = True
             End If
         End If
@@ -279,14 +279,14 @@ Public Class frmResetDiagnostica
         Dim AddressResult As Integer
         Dim OutErr As Boolean
         Dim DeviceName As String = ""
-        Dim startAddress As New GallaNor.AddressS()
+        Dim startAddress As New CalneZa.AddressS()
         Dim SliceIdx As Integer()
         Dim j As Integer
         Dim MyData As UInt64
         Dim MyMsgBoxTitle As String = ""
-        Dim addr_vers As New GallaNor.AddressS()
+        Dim addr_vers As New CalneZa.AddressS()
         Dim VersionStatusB(-1) As Byte
-        Dim BarForm1 As GallaNor.BarForm = Nothing
+        Dim BarForm1 As CalneZa.BarForm = Nothing
 
         ' Any runtime error shows a message, then resumes at ExitSub, so the progress form is
         ' closed on every path after it is created.
@@ -333,7 +333,7 @@ Public Class frmResetDiagnostica
         ' If the device configuration could not be read, ItemSize stays 0. The loop below then
         ' does not run and only the empty progress form is shown.
         Call ds.Dispose()
-        BarForm1 = New GallaNor.BarForm("")
+        BarForm1 = New CalneZa.BarForm("")
         BarForm1.Show()
         ' The bar runs from 0 to the last item index. For example, ItemSize = 10 gives a maximum
         ' of 9.
@@ -380,7 +380,7 @@ Public Class frmResetDiagnostica
             Next
             ' Every pass waits here, so each item costs at least 300 ms. For example, 20 items
             ' with no retries take at least 6 s.
-            GallaNor.TimeModule.msPause(300)
+            CalneZa.TimeModule.msPause(300)
 
             ' The flag is cleared before each read-back, so a retry that passes clears the failed
             ' state from the previous attempt.
@@ -444,9 +444,9 @@ err_:
         Dim MyReadFromDevice As Boolean
         Dim OutErr0 As Boolean
         Dim DeviceName As String = ""
-        Dim AddressResp As New GallaNor.AddressS()
-        Dim AddressRequest As New GallaNor.AddressS()
-        Dim addr_vers As New GallaNor.AddressS()
+        Dim AddressResp As New CalneZa.AddressS()
+        Dim AddressRequest As New CalneZa.AddressS()
+        Dim addr_vers As New CalneZa.AddressS()
         Dim OutErr As Boolean
         Dim MyData(-1) As Byte
 
@@ -521,9 +521,9 @@ err_:
     Public Sub ResetDiag_X(ByVal DeviceFileFullPathWithMultiDeviceIDIFRequired As String)
         Dim MyPresaInCarico As Boolean
         Dim DeviceName As String = ""
-        Dim AddressRequest As New GallaNor.AddressS()
-        Dim AddressResp As New GallaNor.AddressS()
-        Dim addr_vers As New GallaNor.AddressS()
+        Dim AddressRequest As New CalneZa.AddressS()
+        Dim AddressResp As New CalneZa.AddressS()
+        Dim addr_vers As New CalneZa.AddressS()
         Dim MyData(-1) As Byte
         Dim ReqValue As UInt32
         Dim ReqSize As Integer
@@ -570,7 +570,7 @@ err_:
                         ' CUInt raises for negative values or values above UInt32.MaxValue. The
                         ' Catch turns that into ErrVal, so the user sees the same message as for
                         ' text that does not parse.
-                        ReqValue = CUInt(GallaNor.StringModule.ValTollerante_EsaDecSeparatori(GallaNor.StringModule.StringaNonNull(TareX.Rows(0), "RequestValue"), ErrVal))
+                        ReqValue = CUInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori(CalneZa.StringModule.StringaNonNull(TareX.Rows(0), "RequestValue"), ErrVal))
                     Catch ex As Exception
                         ErrVal = True
                     End Try
@@ -586,13 +586,13 @@ err_:
                     Exit Sub
                 Else
                     Try
-                        ReqSize = CInt(GallaNor.StringModule.ValVirgole(GallaNor.StringModule.StringaNonNull(TareX.Rows(0), "RequestSize"), ErrVal))
+                        ReqSize = CInt(CalneZa.StringModule.ValVirgole(CalneZa.StringModule.StringaNonNull(TareX.Rows(0), "RequestSize"), ErrVal))
                     Catch ex As Exception
                         ErrVal = True
                     End Try
                     ' The size must parse, pass IsLong, and lie from 1 to 4 bytes. For example,
                     ' "2" is accepted, while "0", "5" and "2.5" are rejected.
-                    If (ReqSize < 1) Or (ReqSize > 4) Or (Not GallaNor.StringModule.IsLong(GallaNor.StringModule.StringaNonNull(TareX.Rows(0), "RequestSize"))) Or ErrVal Then
+                    If (ReqSize < 1) Or (ReqSize > 4) Or (Not CalneZa.StringModule.IsLong(CalneZa.StringModule.StringaNonNull(TareX.Rows(0), "RequestSize"))) Or ErrVal Then
                         Call ds.Dispose()
                         MsgBox("Wrong value for RequestSize.", MsgBoxStyle.Exclamation, "Db Error!")
                         Exit Sub
@@ -617,7 +617,7 @@ err_:
                     Try
                         ' ReadValue is unsigned, so a negative ResponseValue can never match it in
                         ' the poll below.
-                        RespValue = CInt(GallaNor.StringModule.ValTollerante_EsaDecSeparatori(GallaNor.StringModule.StringaNonNull(TareX.Rows(0), "ResponseValue"), ErrVal))
+                        RespValue = CInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori(CalneZa.StringModule.StringaNonNull(TareX.Rows(0), "ResponseValue"), ErrVal))
                     Catch ex As Exception
                         ErrVal = True
                     End Try
@@ -633,11 +633,11 @@ err_:
                     Exit Sub
                 Else
                     Try
-                        RespSize = CInt(GallaNor.StringModule.ValVirgole(GallaNor.StringModule.StringaNonNull(TareX.Rows(0), "ResponseSize"), ErrVal))
+                        RespSize = CInt(CalneZa.StringModule.ValVirgole(CalneZa.StringModule.StringaNonNull(TareX.Rows(0), "ResponseSize"), ErrVal))
                     Catch ex As Exception
                         ErrVal = True
                     End Try
-                    If (RespSize < 1) Or (RespSize > 4) Or (Not GallaNor.StringModule.IsLong(GallaNor.StringModule.StringaNonNull(TareX.Rows(0), "ResponseSize"))) Or ErrVal Then
+                    If (RespSize < 1) Or (RespSize > 4) Or (Not CalneZa.StringModule.IsLong(CalneZa.StringModule.StringaNonNull(TareX.Rows(0), "ResponseSize"))) Or ErrVal Then
                         Call ds.Dispose()
                         MsgBox("Wrong value for ResponseSize.", MsgBoxStyle.Exclamation, "Db Error!")
                         Exit Sub
@@ -650,7 +650,7 @@ err_:
                     Exit Sub
                 Else
                     Try
-                        Timeout_ms = CLng(GallaNor.StringModule.ValVirgole(GallaNor.StringModule.StringaNonNull(TareX.Rows(0), "TimeOut_ms"), ErrVal))
+                        Timeout_ms = CLng(CalneZa.StringModule.ValVirgole(CalneZa.StringModule.StringaNonNull(TareX.Rows(0), "TimeOut_ms"), ErrVal))
                     Catch ex As Exception
                         ErrVal = True
                     End Try

@@ -24,7 +24,7 @@ Public Class frmSetCom
     ''' </summary>
     Public Sub Load2(ByVal id_menu As String)
         Screen_name = DorroLio.EFIDbModule.Trasforma_CallerName(id_menu)
-        GallaNor.EvneZa.Carico_lingua_form(MessageTexts.DialogTexts.f_BDM, StartupModule.LanguageCode, Me, Me.Name, True)
+        CalneZa.EvneZa.Carico_lingua_form(MessageTexts.DialogTexts.f_BDM, StartupModule.LanguageCode, Me, Me.Name, True)
         'Titolo
         My.Forms.frmMDI.Title.Text = DeviceGridUtilities.DeviceGridHelper.GetLocalizedMenuText("frmMainMenu", id_menu, Nothing)
         ''''Carico stato dei controlli e checkboxes
@@ -116,59 +116,59 @@ Public Class frmSetCom
         ' Every call rewrites all flags, not just the one that changed. The StartupModule value is
         ' updated first, and the stored string is built from that same value, so memory and
         ' configuration stay in step.
-        StartupModule.LearnEnabled = GallaNor.MathModule.TrueToOne(_LEARNENABLE_0.Checked)
+        StartupModule.LearnEnabled = CalneZa.MathModule.TrueToOne(_LEARNENABLE_0.Checked)
         ' Arguments after the region are section, key and value. The section and key names must
         ' match the ones used where these settings are read at startup.
         StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "Learn", "Enabled", CStr(StartupModule.LearnEnabled), False, False)
-        StartupModule.SetupMapEnabled = GallaNor.MathModule.TrueToOne(_setupmap_0.Checked)
+        StartupModule.SetupMapEnabled = CalneZa.MathModule.TrueToOne(_setupmap_0.Checked)
         StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "SetupMap", "Enabled", CStr(StartupModule.SetupMapEnabled), False, False)
-        StartupModule.CustomToolsEnabled = GallaNor.MathModule.TrueToOne(CustomToolsCheckBox.Checked)
+        StartupModule.CustomToolsEnabled = CalneZa.MathModule.TrueToOne(CustomToolsCheckBox.Checked)
         StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "CustomTools", "Enabled", CStr(StartupModule.CustomToolsEnabled), False, False)
-        StartupModule.Md5CalculationEnabled = GallaNor.MathModule.TrueToOne(calculateMD5ofDownloadedCalibrations.Checked)
+        StartupModule.Md5CalculationEnabled = CalneZa.MathModule.TrueToOne(calculateMD5ofDownloadedCalibrations.Checked)
         StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "CalculateMD5", "Enabled", CStr(StartupModule.Md5CalculationEnabled), False, False)
-        StartupModule.Md5CheckCommandEnabled = GallaNor.MathModule.TrueToOne(ShowMD5VerificationCommand.Checked)
+        StartupModule.Md5CheckCommandEnabled = CalneZa.MathModule.TrueToOne(ShowMD5VerificationCommand.Checked)
         StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "MD5CheckCommand", "Enabled", CStr(StartupModule.Md5CheckCommandEnabled), False, False)
-        StartupModule.HdpCrpEnabled = GallaNor.MathModule.TrueToOne(_HDRCRPManagement_0.Checked)
+        StartupModule.HdpCrpEnabled = CalneZa.MathModule.TrueToOne(_HDRCRPManagement_0.Checked)
         StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "HDP_CRP", "Enabled", CStr(StartupModule.HdpCrpEnabled), False, False)
-        StartupModule.HdpCrpShowDeviceNameEnabled = GallaNor.MathModule.TrueToOne(ShowDeviceName.Checked)
+        StartupModule.HdpCrpShowDeviceNameEnabled = CalneZa.MathModule.TrueToOne(ShowDeviceName.Checked)
         StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "HDP_CRP_ShowDeviceName", "Enabled", CStr(StartupModule.HdpCrpShowDeviceNameEnabled), False, False)
-        StartupModule.HdpCrpIncludeDeviceNameEnabled = GallaNor.MathModule.TrueToOne(IncludeDeviceNameInCRPFiles.Checked)
+        StartupModule.HdpCrpIncludeDeviceNameEnabled = CalneZa.MathModule.TrueToOne(IncludeDeviceNameInCRPFiles.Checked)
         StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "HDP_CRP_IncludeDeviceNameInCRP", "Enabled", CStr(StartupModule.HdpCrpIncludeDeviceNameEnabled), False, False)
-        StartupModule.NkftEnabled = GallaNor.MathModule.TrueToOne(NewKernelFilesTransmission.Checked)
+        StartupModule.NkftEnabled = CalneZa.MathModule.TrueToOne(NewKernelFilesTransmission.Checked)
         StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "NKFT", "Enabled", CStr(StartupModule.NkftEnabled), False, False)
-        StartupModule.CrpOutputEnabled = GallaNor.MathModule.TrueToOne(_CRPenable_0.Checked)
+        StartupModule.CrpOutputEnabled = CalneZa.MathModule.TrueToOne(_CRPenable_0.Checked)
         StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "CRPOutput", "Enabled", CStr(StartupModule.CrpOutputEnabled), False, False)
-        StartupModule.ResetDiagEnabled = GallaNor.MathModule.TrueToOne(_ResetDiagEnable_0.Checked)
+        StartupModule.ResetDiagEnabled = CalneZa.MathModule.TrueToOne(_ResetDiagEnable_0.Checked)
         StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "ResetDiag", "Enabled", CStr(StartupModule.ResetDiagEnabled), False, False)
-        StartupModule.OutputDiagnosisEnabled = GallaNor.MathModule.TrueToOne(_DiagnosiOutput_0.Checked)
+        StartupModule.OutputDiagnosisEnabled = CalneZa.MathModule.TrueToOne(_DiagnosiOutput_0.Checked)
         StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "OutputDiagnosis", "Enabled", CStr(StartupModule.OutputDiagnosisEnabled), False, False)
-        StartupModule.CounterResetEnabled = GallaNor.MathModule.TrueToOne(_CounterReset_0.Checked)
+        StartupModule.CounterResetEnabled = CalneZa.MathModule.TrueToOne(_CounterReset_0.Checked)
         StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "CounterReset", "Enabled", CStr(StartupModule.CounterResetEnabled), False, False)
 
         ' From here on, flags use BoolToInt01 instead of TrueToOne. Load reads these with "<> 0",
         ' so any non-zero result counts as checked.
-        StartupModule.NameAndDateChangeEnabled = GallaNor.MathModule.BoolToInt01(NameAndDateChange.Checked)
+        StartupModule.NameAndDateChangeEnabled = CalneZa.MathModule.BoolToInt01(NameAndDateChange.Checked)
         StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "NameAndDateChange", "Enabled", CStr(StartupModule.NameAndDateChangeEnabled), False, False)
 
-        StartupModule.NameAndDateChangeConfirmationEnabled = GallaNor.MathModule.BoolToInt01(NameAndDateChangeConfirmation.Checked)
+        StartupModule.NameAndDateChangeConfirmationEnabled = CalneZa.MathModule.BoolToInt01(NameAndDateChangeConfirmation.Checked)
         StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "NameAndDateChangeConfirmationRequest", "Enabled", CStr(StartupModule.NameAndDateChangeConfirmationEnabled), False, False)
 
-        StartupModule.ConsistencyCheckEnabled = GallaNor.MathModule.BoolToInt01(continuouslyReadECUID.Checked)
+        StartupModule.ConsistencyCheckEnabled = CalneZa.MathModule.BoolToInt01(continuouslyReadECUID.Checked)
         StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "ConsistencyCheckDeviceFirmware", "Enabled", CStr(StartupModule.ConsistencyCheckEnabled), False, False)
 
-        StartupModule.EncryptionVisible = GallaNor.MathModule.BoolToInt01(VisualizzaStatoCriptatura.Checked)
+        StartupModule.EncryptionVisible = CalneZa.MathModule.BoolToInt01(VisualizzaStatoCriptatura.Checked)
         StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "Encryption", "Visible", CStr(StartupModule.EncryptionVisible), False, False)
 
-        StartupModule.RemovableDrivesDetectionEnabled = GallaNor.MathModule.BoolToInt01(RemovableDrivesDetectionCheckBox.Checked)
+        StartupModule.RemovableDrivesDetectionEnabled = CalneZa.MathModule.BoolToInt01(RemovableDrivesDetectionCheckBox.Checked)
         StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "RemovableDrivesDetection", "Enabled", CStr(StartupModule.RemovableDrivesDetectionEnabled), False, False)
 
-        StartupModule.NetworkDrivesDetectionEnabled = GallaNor.MathModule.BoolToInt01(NetworkDrivesDetectionCheckBox.Checked)
+        StartupModule.NetworkDrivesDetectionEnabled = CalneZa.MathModule.BoolToInt01(NetworkDrivesDetectionCheckBox.Checked)
         StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "NetworkDrivesDetection", "Enabled", CStr(StartupModule.NetworkDrivesDetectionEnabled), False, False)
 
-        StartupModule.ResetOptionFlag = GallaNor.MathModule.BoolToInt01(AutomaticallySelectTheSameDeviceInAllPages.Checked)
+        StartupModule.ResetOptionFlag = CalneZa.MathModule.BoolToInt01(AutomaticallySelectTheSameDeviceInAllPages.Checked)
         StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "AutomaticallySelectTheSameDeviceInAllPages", "Enabled", CStr(StartupModule.ResetOptionFlag), False, False)
 
-        StartupModule.MemoryAreasReadingEnabled = GallaNor.MathModule.BoolToInt01(LetturaMemoriaEnabled.Checked)
+        StartupModule.MemoryAreasReadingEnabled = CalneZa.MathModule.BoolToInt01(LetturaMemoriaEnabled.Checked)
         StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "MemoryAreasReading", "Enabled", CStr(StartupModule.MemoryAreasReadingEnabled), False, False)
 
         ' Runs after all writes so the menu is rebuilt from the complete, updated flag set.

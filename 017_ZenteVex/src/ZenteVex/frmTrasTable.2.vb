@@ -1,6 +1,6 @@
 Imports System.Windows.Forms
 Imports System.IO
-Imports GallaNor
+Imports CalneZa
 Imports JalriRia
 Imports PriteVia
 Imports DeviceGridUtilities

@@ -1,4 +1,4 @@
-Imports GallaNor.CommonModuleAC
+Imports CalneZa.CommonModuleAC
 Namespace ZenteVex
 Partial Public Class frmTrasTable
     Inherits UserControl

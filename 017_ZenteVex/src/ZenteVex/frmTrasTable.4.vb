@@ -1,6 +1,6 @@
 Imports DeviceGridUtilities
 Imports DeviceProgramming
-Imports GallaNor
+Imports CalneZa
 Imports PriteVia
 
 Namespace ZenteVex

@@ -1,6 +1,6 @@
 Imports System.IO
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
 Imports App.Notifications
 Imports DeviceGridUtilities
 Imports DeviceProgramming

@@ -1,7 +1,7 @@
 Imports GallaNor.ProceduresModuleAC
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.StringModule
-Imports GallaNor.FormAndControlModule
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.StringModule
+Imports CalneZa.FormAndControlModule
 Imports PriteVia
 Imports DeviceGridUtilities
 Imports DeviceProgramming

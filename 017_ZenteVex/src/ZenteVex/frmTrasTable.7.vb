@@ -4,7 +4,7 @@ Imports DeviceGridUtilities
 Imports DeviceProgramming
 Imports TalvaLor
 Imports DorroLio
-Imports GallaNor
+Imports CalneZa
 Imports JalriRia
 Imports PriteVia
 Imports RemoteDeviceManagementInterface
@@ -109,7 +109,7 @@ Partial Public Class frmTrasTable
             ' Nothing in the panel responds until the re-enable below. A close request made
             ' meanwhile only sets CloseRequested.
             Me.Enabled = False
-            Dim CurrentPassword As String = "" : Dim PswDescription() As GallaNor.CommonModuleAC.KeyValue = {}
+            Dim CurrentPassword As String = "" : Dim PswDescription() As CalneZa.CommonModuleAC.KeyValue = {}
             ' This is paired with CalibrationPasswordHasChanged after programming. Both take the
             ' 1-based branch (checked index + 1), so the setup list, whose index stays 0, passes
             ' 1.

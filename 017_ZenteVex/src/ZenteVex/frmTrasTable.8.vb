@@ -76,13 +76,13 @@ Partial Public Class frmTrasTable
                             ControlHelper.MessageBoxHelper.WriteMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.CurrentLanguage, MessageTexts.DialogTexts.MessageTable, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 103, frmMsg)
                             Exit Sub
                         End If
-                    Loop While GallaNor.FileModule.FileIsInUse(FullFileNameParam)
+                    Loop While CalneZa.FileModule.FileIsInUse(FullFileNameParam)
 
                     Dim filtro, titolo As String
                     titolo = ""
                     filtro = ""
 
-                    filtro = GallaNor.ECTConst.filtroAltreCalibrazioniSxx_Save1
+                    filtro = CalneZa.ECTConst.filtroAltreCalibrazioniSxx_Save1
                     ' A leading pipe would shift the description/pattern pairs of the filter, and
                     ' the dialog rejects such a string.
                     If filtro.StartsWith("|") Then
@@ -102,7 +102,7 @@ Partial Public Class frmTrasTable
                     Do
                         myDlg.InitialDirectory = ControlHelper.MessageBoxHelper.CleanFileName(ControlHelper.MessageBoxHelper.GetLocation(TreeDirectoryControl))
 
-                        myDlg.FileName = GallaNor.FileModule.GetFileWithoutExt(StrFileNameParam)
+                        myDlg.FileName = CalneZa.FileModule.GetFileWithoutExt(StrFileNameParam)
                         myDlg.Title = titolo
                         ' This evaluates to "S19"; DefaultExt is given without the dot.
                         myDlg.DefaultExt = UCase(Replace(".S19", ".", ""))
@@ -136,14 +136,14 @@ Partial Public Class frmTrasTable
                         Else
                             CheckExt = True
                         End If
-                    Loop While (CheckExt = False) OrElse (Len(GallaNor.FileModule.GetFileExtWithoutDot(myDlg.FileName)) <= 0)
+                    Loop While (CheckExt = False) OrElse (Len(CalneZa.FileModule.GetFileExtWithoutDot(myDlg.FileName)) <= 0)
 
                     StrFileExt = ""
 
                     ' Names of four characters or fewer are skipped without any message.
                     If Len(Trim(myDlg.FileName)) > 4 Then 'se questa lunghezza inferiore allora file inesistente o estensione
                         StrFileExt = Trim(myDlg.FileName)
-                        Dim CurrExt As String = "." & GallaNor.FileModule.GetExtension(StrFileExt)
+                        Dim CurrExt As String = "." & CalneZa.FileModule.GetExtension(StrFileExt)
 
                         If StrFileExt = "" Then
                             'nothing to do exit
@@ -215,7 +215,7 @@ Partial Public Class frmTrasTable
         Dim StrFileExt As String = ""
         Dim StrFilePath As String = ""
         ' The extension split off here is what is passed to SalvaBufferSRecord as the format.
-        GallaNor.FileModule.dividi_nome_file(StrFileName, StrFilePath, StrSerialNumber, StrFileExt)
+        CalneZa.FileModule.dividi_nome_file(StrFileName, StrFilePath, StrSerialNumber, StrFileExt)
 
         Dim address_start As ULong
         Dim address_stop As ULong
@@ -298,7 +298,7 @@ Partial Public Class frmTrasTable
         Dim StrSerialNumber As String = ""
         Dim StrFileExt As String = ""
         Dim StrFilePath As String = ""
-        GallaNor.FileModule.dividi_nome_file(StrFileName, StrFilePath, StrSerialNumber, StrFileExt)
+        CalneZa.FileModule.dividi_nome_file(StrFileName, StrFilePath, StrSerialNumber, StrFileExt)
 
         Dim address_start As ULong = 0
         Dim address_stop As ULong = 0

@@ -1,8 +1,8 @@
 #Region " Imports "
 
 Imports DorroLio.EvmeLor
-Imports GallaNor.EvneZa
-Imports GallaNor.CommonModuleAC
+Imports CalneZa.EvneZa
+Imports CalneZa.CommonModuleAC
 Imports GallaNor.EditorTextObject
 Imports RemoteDeviceManagementInterface
 Imports System.IO
@@ -11,8 +11,8 @@ Imports ECTSCLibrary
 Imports ECTSCLibrary2
 Imports ExpandableGridView
 Imports GallaNor.GridModuleAC2
-Imports GallaNor
-Imports GallaNor.StringModule
+Imports CalneZa
+Imports CalneZa.StringModule
 Imports TalvaLor
 Imports DevComponents.DotNetBar
 Imports DevComponents.AdvTree
@@ -162,7 +162,7 @@ Partial Public Class frmTrasTable
                             riceviSubdataset = True
                         Else
 
-                            Dim riceviIndirizziPerSalvataggio As New GallaNor.FrmListaStringhePlain
+                            Dim riceviIndirizziPerSalvataggio As New CalneZa.FrmListaStringhePlain
 
                             Carico_lingua_form(DialogTexts.campo_da_selezionare, StartupModule.LanguageCode, riceviIndirizziPerSalvataggio, "frmListaStringhePlain", False)
                             riceviIndirizziPerSalvataggio.SearchVisible = False

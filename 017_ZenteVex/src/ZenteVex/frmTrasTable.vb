@@ -4,7 +4,7 @@ Imports DevComponents.DotNetBar
 Imports System.IO
 Imports System.Type
 Imports System.Data.Common
-Imports GallaNor.EvneZa
+Imports CalneZa.EvneZa
 Imports ControlHelper
 Imports PriteVia
 Imports DeviceProgramming
@@ -66,9 +66,9 @@ Partial Public Class frmTrasTable
         Try
             ListaDevice.Select()
         Catch ex As Exception
-            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
         End Try
-        GallaNor.MessageModule.SendDebugMessage(5, "Mem TT.load2 6")
+        CalneZa.MessageModule.SendDebugMessage(5, "Mem TT.load2 6")
 
         ' The timer starts only after the grids and device lists are built.
         MyTimer.Enabled = True
@@ -129,7 +129,7 @@ Partial Public Class frmTrasTable
                 MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.FormLanguage, DialogTexts.CommonMessages, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 103, args)
                 Exit Sub
             End If
-        Loop While GallaNor.FileModule.FileIsInUse(nome_file_bin_full)
+        Loop While CalneZa.FileModule.FileIsInUse(nome_file_bin_full)
 
         Dim myHdrCptInfo As String = ""
         Dim allDbRows As New List(Of String)
@@ -304,7 +304,7 @@ Partial Public Class frmTrasTable
                 MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.FormLanguage, DialogTexts.CommonMessages, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 103, args)
                 Exit Sub
             End If
-        Loop While GallaNor.FileModule.FileIsInUse(NomeFileBin)
+        Loop While CalneZa.FileModule.FileIsInUse(NomeFileBin)
 
         Dim calTableIndex As Integer
         ' A negative index means no destination table is checked. Nothing is saved and no message

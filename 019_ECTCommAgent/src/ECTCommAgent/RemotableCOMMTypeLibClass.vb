@@ -1,6 +1,7 @@
 Option Explicit On
 
 Imports GallaNor
+Imports CalneZa
 Imports TalvaLor
 
 

@@ -1,6 +1,6 @@
 Option Explicit On
 
-Imports GallaNor
+Imports CalneZa
 Imports TalvaLor
 Imports System.Runtime.Remoting
 Imports System.Runtime.Remoting.Channels

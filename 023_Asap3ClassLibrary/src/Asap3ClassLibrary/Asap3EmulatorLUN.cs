@@ -3,7 +3,7 @@ namespace Asap3ClassLibrary;
 #region Using Directives
 
 using TalvaLor;
-using GallaNor;
+using CalneZa;
 using System.Collections.Concurrent;
 
 

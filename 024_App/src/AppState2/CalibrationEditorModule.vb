@@ -1,9 +1,9 @@
-Imports GallaNor
+Imports CalneZa
 
 Namespace AppState2
     Module CalibrationEditorModule
         Public WaitFlag As Boolean
-        Public AppVersion As GallaNor.VersionModule.MyVersion
+        Public AppVersion As CalneZa.VersionModule.MyVersion
         Public OpenerFormOpen As Boolean
         Public PollCount As Integer
         Public RefreshCounter As Integer
@@ -383,7 +383,7 @@ Namespace AppState2
                         ' whether a window named "ECT Charting Tool" exists. The animation flags
                         ' of loaded calibrations are pushed then.
                         If My.Computer.Clock.TickCount - LastWindowCheckTime > WindowCheckIntervalMs Then
-                            AppState.CalibrationGlobals.IsDirty = GallaNor.ProcessAndWindowModule.ProcessDefinedByWindowNameExists("ECT Charting Tool")
+                            AppState.CalibrationGlobals.IsDirty = CalneZa.ProcessAndWindowModule.ProcessDefinedByWindowNameExists("ECT Charting Tool")
                             LastWindowCheckTime = My.Computer.Clock.TickCount
 
                             For i_var As Integer = 0 To UBound(AppState.CalibrationGlobals.Calibrations)
@@ -699,7 +699,7 @@ Namespace AppState2
                                                 ' 0x20, length 16 covers 0x1020-0x102F, so a 4-byte
                                                 ' change at 0x1024 (ending 0x1027) matches. A change
                                                 ' that spans two objects matches neither.
-                                                If Convert.ToUInt64(AppState.CalibrationGlobals.Calibrations(jel).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue + CType(AppState.CalibrationGlobals.Calibrations(jel).OGGETTI_ARRAY(i), GallaNor.OggettoDescrittoreClass).byte_inizio.QByte) <= indirizzo_iniz_changed_area And Convert.ToUInt64(AppState.CalibrationGlobals.Calibrations(jel).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue + CType(AppState.CalibrationGlobals.Calibrations(jel).OGGETTI_ARRAY(i), GallaNor.OggettoDescrittoreClass).byte_inizio.QByte) + CType(AppState.CalibrationGlobals.Calibrations(jel).OGGETTI_ARRAY(i), GallaNor.OggettoDescrittoreClass).lunghezza_in_bytes.QByte - 1 >= indirizzo_iniz_changed_area + size_changed_area - 1 Then
+                                                If Convert.ToUInt64(AppState.CalibrationGlobals.Calibrations(jel).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue + CType(AppState.CalibrationGlobals.Calibrations(jel).OGGETTI_ARRAY(i), CalneZa.OggettoDescrittoreClass).byte_inizio.QByte) <= indirizzo_iniz_changed_area And Convert.ToUInt64(AppState.CalibrationGlobals.Calibrations(jel).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue + CType(AppState.CalibrationGlobals.Calibrations(jel).OGGETTI_ARRAY(i), CalneZa.OggettoDescrittoreClass).byte_inizio.QByte) + CType(AppState.CalibrationGlobals.Calibrations(jel).OGGETTI_ARRAY(i), CalneZa.OggettoDescrittoreClass).lunghezza_in_bytes.QByte - 1 >= indirizzo_iniz_changed_area + size_changed_area - 1 Then
                                                     indice_var = i
                                                     Exit For
                                                 End If
@@ -715,12 +715,12 @@ Namespace AppState2
                                                     Dim old_ogg_index As Integer
                                                     old_ogg_index = AppState.CalibrationGlobals.Calibrations(jel).indice_oggetto
                                                     If old_ogg_index = indice_var Then
-                                                        CType(AppState.CalibrationGlobals.Calibrations(jel).OGGETTI_ARRAY(indice_var), GallaNor.OggettoDescrittoreClass).GiaLetto = False
+                                                        CType(AppState.CalibrationGlobals.Calibrations(jel).OGGETTI_ARRAY(indice_var), CalneZa.OggettoDescrittoreClass).GiaLetto = False
 
                                                         CalibrationEditor2.CalibrationFormHelper.TrySelectTreeObject(jel)
                                                     End If
                                                 Else
-                                                    CType(AppState.CalibrationGlobals.Calibrations(jel).OGGETTI_ARRAY(indice_var), GallaNor.OggettoDescrittoreClass).GiaLetto = False
+                                                    CType(AppState.CalibrationGlobals.Calibrations(jel).OGGETTI_ARRAY(indice_var), CalneZa.OggettoDescrittoreClass).GiaLetto = False
                                                     If App.Calibration.CalibrationGridHelper.LoadObjectDescriptor(jel, indice_var) Then
                                                         DescriptorReader.DescriptorLookup.RefreshTreeNode(jel, AppState.CalibrationGlobals.CalibrationMenus(jel).ElencoGruppiEOggettiTreeDEV.Nodes(0), True)
 

@@ -2,7 +2,7 @@ Imports TalvaLor
 Imports ECTCheckSumProvider
 Imports Nevron.Chart
 Imports Nevron.Chart.WinForm
-Imports GallaNor
+Imports CalneZa
 Imports DorroLio
 Imports ECTTabOrder
 Imports AppState

@@ -17,7 +17,7 @@ Module ApplicationModule
 
   Public ContentArray As TalvaLor.ContenutoArray
 
-  Public GraphSettings As GallaNor.EvneZa.Graph_variables
+  Public GraphSettings As CalneZa.EvneZa.Graph_variables
 
   Public Vertical3DAlignment As Boolean
   Public Vertical2DAlignment As Boolean
@@ -27,9 +27,9 @@ Module ApplicationModule
   Public ToolbarImages As ImageList
   Public CompareCheckImages As ImageList
 
-  Public AboutDialog As GallaNor.AboutBox
+  Public AboutDialog As CalneZa.AboutBox
 
-  Public GpsSettings As GallaNor.ECTGPSettings
+  Public GpsSettings As CalneZa.ECTGPSettings
 
   Public SharedData As DorroLio.EvmeLor
   Public DeviceScanner As TalvaLor.ECTScanForDevice
@@ -42,7 +42,7 @@ Module ApplicationModule
   Public RemoteChartStarter As RemotableChartValueGetSetStartStop.RemotableChartValueGetSetStartStopClass
   Public RemoteChartValues As RemotableChartValueGetSetInterface.IRemotableChartValueGetSetInterface
 
-  Public LocalSharedData As GallaNor.EvmeLor
+  Public LocalSharedData As DorroLio.EvmeLor
 
   Public DefaultFont As Font
 
@@ -320,9 +320,9 @@ Module ApplicationModule
     Try
       ' The registry default is 0. Any read or CShort conversion failure is logged and also falls
       ' back to 0.
-      AppState.CalibrationGlobals.LanguageId = CShort(GallaNor.RegistryUtilityModule.GetJalriRiaSettingRegistryValue(False, "Default Language", 0))
+      AppState.CalibrationGlobals.LanguageId = CShort(CalneZa.RegistryUtilityModule.GetJalriRiaSettingRegistryValue(False, "Default Language", 0))
     Catch ex As Exception
-      GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+      CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
       AppState.CalibrationGlobals.LanguageId = 0
     End Try
     ' LanguageMode is the inverse flag: 1 only when LanguageId is 0, which includes the fallback
@@ -394,13 +394,13 @@ Module ApplicationModule
       ' A missing key enables confirmation and persists that choice. Index 1 holds the online flag
       ' and index 0 the offline flag.
       App.Calibration.CalibrationGridHelper.ColumnEnabledFlags(1) = True
-      SharedData.Salva_Settaggi(RemoteDeviceManagement, CurrentAlterDevice, FileChangeNotifier.AppSettingsKeys.CurrentUserName, "ConfirmCalibrationArrayChange_Online", "Enabled", CStr(CInt(GallaNor.MathModule.BoolToInt01(App.Calibration.CalibrationGridHelper.ColumnEnabledFlags(1)))), , False)
+      SharedData.Salva_Settaggi(RemoteDeviceManagement, CurrentAlterDevice, FileChangeNotifier.AppSettingsKeys.CurrentUserName, "ConfirmCalibrationArrayChange_Online", "Enabled", CStr(CInt(CalneZa.MathModule.BoolToInt01(App.Calibration.CalibrationGridHelper.ColumnEnabledFlags(1)))), , False)
     End If
     If (SharedData.Carica_Settaggi(RemoteDeviceManagement, CurrentAlterDevice, FileChangeNotifier.AppSettingsKeys.CurrentUserName, "ConfirmCalibrationArrayChange_Offline", "Enabled", False) <> "") Then
       App.Calibration.CalibrationGridHelper.ColumnEnabledFlags(0) = (SharedData.Carica_Settaggi(RemoteDeviceManagement, CurrentAlterDevice, FileChangeNotifier.AppSettingsKeys.CurrentUserName, "ConfirmCalibrationArrayChange_Offline", "Enabled", False) = "1")
     Else
       App.Calibration.CalibrationGridHelper.ColumnEnabledFlags(0) = True
-      SharedData.Salva_Settaggi(RemoteDeviceManagement, CurrentAlterDevice, FileChangeNotifier.AppSettingsKeys.CurrentUserName, "ConfirmCalibrationArrayChange_Offline", "Enabled", CStr(CInt(GallaNor.MathModule.BoolToInt01(App.Calibration.CalibrationGridHelper.ColumnEnabledFlags(0)))), , False)
+      SharedData.Salva_Settaggi(RemoteDeviceManagement, CurrentAlterDevice, FileChangeNotifier.AppSettingsKeys.CurrentUserName, "ConfirmCalibrationArrayChange_Offline", "Enabled", CStr(CInt(CalneZa.MathModule.BoolToInt01(App.Calibration.CalibrationGridHelper.ColumnEnabledFlags(0)))), , False)
     End If
 
     Carica_PermetteEditSoftPoints()
@@ -540,7 +540,7 @@ Module ApplicationModule
     AppState2.CalibrationEditorModule.LastStandbyCheckTime = My.Computer.Clock.TickCount
 
     Dim readedstring As String
-    readedstring = GallaNor.RegistryUtilityModule.GetEcuComServerRegistryValue("Class")
+    readedstring = CalneZa.RegistryUtilityModule.GetEcuComServerRegistryValue("Class")
 
     If (readedstring = "") Then
 
@@ -551,17 +551,17 @@ Module ApplicationModule
 
     Else
 
-      Dim currecs As GallaNor.VersionModule.MyVersion
-      currecs = GallaNor.BriraLix.DeviceDatabaseEvolutionVersion()
+      Dim currecs As CalneZa.VersionModule.MyVersion
+      currecs = CalneZa.BriraLix.DeviceDatabaseEvolutionVersion()
 
-      Dim devl As GallaNor.VersionModule.MyVersion
+      Dim devl As CalneZa.VersionModule.MyVersion
       devl.Major = 4
       devl.Minor = 12
       devl.Build = 0
       devl.Revision = 0
-      If (GallaNor.VersionModule.VersioneMaggioreOUguale_Main(currecs, devl)) Then
+      If (CalneZa.VersionModule.VersioneMaggioreOUguale_Main(currecs, devl)) Then
 
-        If Not (GallaNor.FileModule.FunctionExists_in_DLL("EcbClientDll.dll", "ecbObj_setCommIntefaceSettings")) Then
+        If Not (CalneZa.FileModule.FunctionExists_in_DLL("EcbClientDll.dll", "ecbObj_setCommIntefaceSettings")) Then
           MsgBox("This version of ECT requires the ECServer TCP/IP 2.7.0 or higher.", MsgBoxStyle.Critical, "Error")
           End
         End If
@@ -573,7 +573,7 @@ Module ApplicationModule
     ' an already created form.
     My.Forms.MainWindow.Show()
 
-    GallaNor.FormAndControlModule.SettaFontMenu(My.Forms.MainWindow, False, AppState.CalibrationGlobals.DisplayScale)
+    CalneZa.FormAndControlModule.SettaFontMenu(My.Forms.MainWindow, False, AppState.CalibrationGlobals.DisplayScale)
 
     My.Forms.MainWindow.Start1.SetText()
 

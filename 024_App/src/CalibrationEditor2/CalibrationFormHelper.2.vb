@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 Imports AppState
 Imports App.Calibration
 Imports CalibrationGridEditor

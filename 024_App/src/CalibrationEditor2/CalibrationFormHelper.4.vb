@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 
 Namespace CalibrationEditor2
   Partial Module CalibrationFormHelper
@@ -44,7 +44,7 @@ Namespace CalibrationEditor2
 
       Select Case e
         Case Keys.Enter
-          Dim pOggetto As OggettoDescrittoreClassFromDatabase = Nothing 'Selected BP for editing the value without DB
+          Dim pOggetto As OggettoDescrittoreClass = Nothing 'Selected BP for editing the value without DB
           Dim pxindex As Integer
           Dim pyIndex As Integer
           Dim pScalingConverter As New GallaNor.ScaleConverter
@@ -53,7 +53,7 @@ Namespace CalibrationEditor2
           Dim pName As String = ""
           Dim pFormat As String = ""
           Dim pUnita As String = ""
-          Dim pListofSelectedBps As New List(Of GallaNor.EvneZa.GridBPsIndexes)
+          Dim pListofSelectedBps As New List(Of CalneZa.EvneZa.GridBPsIndexes)
 
           Dim Xmin As Double
           Dim Xmax As Double
@@ -127,10 +127,10 @@ Namespace CalibrationEditor2
     ''' returns True even with an empty selection, and in that case the axis outputs keep the
     ''' caller's values.
     ''' </summary>
-    Public Function PrepareCellEdit(ByVal Index As Integer, ByVal TableNr As Integer, ByRef OBJECTNode As OggettoDescrittoreClassFromDatabase, ByVal pSelRow As Integer, ByVal pSelCol As Integer,
+    Public Function PrepareCellEdit(ByVal Index As Integer, ByVal TableNr As Integer, ByRef OBJECTNode As OggettoDescrittoreClass, ByVal pSelRow As Integer, ByVal pSelCol As Integer,
                                              ByRef BPsInCurrentSelection As Integer, ByRef BPsInCurrentTable As Integer,
                                              ByRef XScale As GallaNor.ScaleConverter, ByRef Minedit As Double, ByRef Maxedit As Double, ByRef varName As String,
-                                             ByRef VarFormat As String, ByRef ImpVar As String, ByRef ListofSelectedBps As List(Of GallaNor.EvneZa.GridBPsIndexes), ByRef X_min As Double, ByRef X_max As Double,
+                                             ByRef VarFormat As String, ByRef ImpVar As String, ByRef ListofSelectedBps As List(Of CalneZa.EvneZa.GridBPsIndexes), ByRef X_min As Double, ByRef X_max As Double,
                                              ByRef XVarName As String, ByRef XImpVar As String, ByRef XFormat As String, ByRef XvetConversionOriginal() As Double, ByRef YVarName As String,
                                              ByRef YImpVar As String, ByRef YFormat As String, ByRef YvetConversionOriginal() As Double) As Boolean
 
@@ -143,7 +143,7 @@ Namespace CalibrationEditor2
 
       OBJECTNode = AppState.CalibrationGlobals.Calibrations(Index).OGGETTI_ARRAY(TableNr)
 
-      Dim Oggetto_tabella_array_Appoggio As OggettoDescrittoreClassFromDatabase = Nothing
+      Dim Oggetto_tabella_array_Appoggio As OggettoDescrittoreClass = Nothing
 
       'Modifica cambiamento bit index
       If pSelRow > -1 Then
@@ -444,7 +444,7 @@ Namespace CalibrationEditor2
         ' The button can only be enabled for a multi-cell selection, because a single selected
         ' cell always leaves the flag False.
         If Not AppState.CalibrationGlobals.CalibrationMenus(IndexToRefresh).Grid_Filter.GetOnlyOneSelected() Then
-          Dim ListofSelectedBps As New List(Of GallaNor.EvneZa.GridBPsIndexes)
+          Dim ListofSelectedBps As New List(Of CalneZa.EvneZa.GridBPsIndexes)
           AppState.CalibrationGlobals.CalibrationMenus(IndexToRefresh).Grid_Filter.GetSelectedCells(ListofSelectedBps)
           CalibrationEditor.ApplicationModule.CalibrationEditor.RiordinaSelezione(ListofSelectedBps, AllowThreadRegistration)
         Else

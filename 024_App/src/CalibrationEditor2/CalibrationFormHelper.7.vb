@@ -105,7 +105,7 @@ Partial Module CalibrationFormHelper
             If AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.ProtonicReversal Then
                 'IDX1
                 For i = 1 To _
-                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), GallaNor.OggettoDescrittoreClass).Bp1Count
+                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), CalneZa.OggettoDescrittoreClass).Bp1Count
                     AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.SetBp1HeaderText(i, _
                         CType(AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).BPGrid_Column0.Rows(i - 1).Cells(0).Value, String))
                 Next
@@ -113,7 +113,7 @@ Partial Module CalibrationFormHelper
 
                 'IDY1
                 For i = 1 To _
-                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), GallaNor.OggettoDescrittoreClass).Bp1Count
+                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), CalneZa.OggettoDescrittoreClass).Bp1Count
                     AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.SetBp1HeaderText(i, _
                         CType(AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).BPGrid_Row0.Rows(0).Cells(i - 1).Value, String))
                 Next
@@ -122,14 +122,14 @@ Partial Module CalibrationFormHelper
             If AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.ProtonicReversal Then
                 'IDY2
                 For i = 1 To _
-                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), GallaNor.OggettoDescrittoreClass).Bp2Count
+                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), CalneZa.OggettoDescrittoreClass).Bp2Count
                     AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.SetBp2HeaderText(i, _
                             CType(AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).BPGrid_Row0.Rows(0).Cells(i - 1).Value, String))
                 Next
             Else
                 'IDX2
                 For i = 1 To _
-                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), GallaNor.OggettoDescrittoreClass).Bp2Count
+                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), CalneZa.OggettoDescrittoreClass).Bp2Count
                     AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.SetBp2HeaderText(i, _
                             CType(AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).BPGrid_Column0.Rows(i - 1).Cells(0).Value, String))
                 Next
@@ -170,13 +170,13 @@ Partial Module CalibrationFormHelper
             If AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.ProtonicReversal Then
                 'IDX1
                 For i = 1 To _
-                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), GallaNor.OggettoDescrittoreClass).Bp1Count
+                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), CalneZa.OggettoDescrittoreClass).Bp1Count
                     AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).BPGrid_Column0.Rows(i - 1).Cells(0).Value = AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.GetBp1HeaderText(i)
                 Next
             Else
                 'IDY1
                 For i = 1 To _
-                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), GallaNor.OggettoDescrittoreClass).Bp1Count
+                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), CalneZa.OggettoDescrittoreClass).Bp1Count
                     AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).BPGrid_Row0.Rows(0).Cells(i - 1).Value = AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.GetBp1HeaderText(i)
                 Next
             End If
@@ -185,13 +185,13 @@ Partial Module CalibrationFormHelper
             If AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.ProtonicReversal Then
                 'IDY2
                 For i = 1 To _
-                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), GallaNor.OggettoDescrittoreClass).Bp2Count
+                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), CalneZa.OggettoDescrittoreClass).Bp2Count
                     AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).BPGrid_Row0.Rows(0).Cells(i - 1).Value = AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.GetBp2HeaderText(i)
                 Next
             Else
                 'IDX2
                 For i = 1 To _
-                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), GallaNor.OggettoDescrittoreClass).Bp2Count
+                    CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(iCal), CalneZa.OggettoDescrittoreClass).Bp2Count
                     AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).BPGrid_Column0.Rows(i - 1).Cells(0).Value = AppState.CalibrationGlobals.CalibrationMenus(Indice_dispositivo).Grid_Filter.GetBp2HeaderText(i)
                 Next
             End If
@@ -210,8 +210,8 @@ Partial Module CalibrationFormHelper
     ''' </summary>
     Sub LoadObjectFromDatabase(ByVal Indice_dispositivo As Integer)
         Dim POint_idx As Integer, Page_idx As Integer
-        Dim objCalDescriptorPD As GallaNor.OggettoDescrittoreClassFromDatabase
-        objCalDescriptorPD = New GallaNor.OggettoDescrittoreClassFromDatabase
+        Dim objCalDescriptorPD As CalneZa.OggettoDescrittoreClass
+        objCalDescriptorPD = New CalneZa.OggettoDescrittoreClass
 
         CalibrationGridHelper.LoadAndVerifyChecksum(Indice_dispositivo, objCalDescriptorPD, POint_idx, Page_idx, False)
         CalibrationGridHelper.ShowChecksumLabels(Indice_dispositivo, objCalDescriptorPD, POint_idx, Page_idx)
@@ -251,7 +251,7 @@ Partial Module CalibrationFormHelper
 
                 ' Clears GiaLetto on the selected descriptor before the cell is entered and the
                 ' change is applied.
-                CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(indice_oggetto), GallaNor.OggettoDescrittoreClass).GiaLetto = False
+                CType(AppState.CalibrationGlobals.Calibrations(Indice_dispositivo).OGGETTI_ARRAY(indice_oggetto), CalneZa.OggettoDescrittoreClass).GiaLetto = False
 
 
                 ' BUTTON20 is read before EnterGridCell. If entering the cell changes its checked

@@ -1,4 +1,5 @@
 Imports GallaNor
+Imports CalneZa
 Imports App.Calibration
 Imports AppState
 
@@ -21,7 +22,7 @@ Partial Module CalibrationFormHelper
                 '---------------------------------------------------------------
                 'offset $
                 '---------------------------------------------------------------
-                Dim objectDescriptor As OggettoDescrittoreClassFromDatabase = Nothing
+                Dim objectDescriptor As OggettoDescrittoreClass = Nothing
                 Dim scaleConverter As New ScaleConverter
 
                 Dim rowIndex As Integer
@@ -59,7 +60,7 @@ Partial Module CalibrationFormHelper
                 '---------------------------------------------------------------
                 'gain 
                 '---------------------------------------------------------------
-                Dim objectDescriptor As OggettoDescrittoreClassFromDatabase = Nothing
+                Dim objectDescriptor As OggettoDescrittoreClass = Nothing
                 Dim scaleConverter As New ScaleConverter
 
                 Dim rowIndex As Integer
@@ -101,7 +102,7 @@ Partial Module CalibrationFormHelper
                 'zero P.ADC int
                 'zero S.ADC ext
                 '---------------------------------------------------------------
-                Dim objectDescriptor As OggettoDescrittoreClassFromDatabase = Nothing
+                Dim objectDescriptor As OggettoDescrittoreClass = Nothing
                 Dim scaleConverter As New ScaleConverter
 
                 Dim rowIndex As Integer

@@ -1,5 +1,5 @@
 Imports DorroLio
-Imports GallaNor
+Imports CalneZa
 Imports AppState
 Imports AppState2
 Imports AppWindowState
@@ -102,7 +102,7 @@ Friend Class MainForm
 
         CalibTab.ImageList = CalibImageList
 
-        GallaNor.CommonModuleAC.Register_WM_ECTDN_x()
+        CalneZa.CommonModuleAC.Register_WM_ECTDN_x()
         ClsMsg = New DalmeTra.clsWindowMessaging
 
         '_______________________________________________________________________________
@@ -112,20 +112,20 @@ Friend Class MainForm
         CalibrationEditorModule.InitializeForm()
 
         ' CloseMode is set to 1 only when this check is False. Otherwise it is left unchanged.
-        If GallaNor.ProcessAndWindowModule.MainManuModuleIsNOTRunning() Then
+        If CalneZa.ProcessAndWindowModule.MainManuModuleIsNOTRunning() Then
 
         Else
             CalibrationProgressMonitor.CloseMode = 1
         End If
 
-        view_controlcontainter.Font = New Drawing.Font(view_controlcontainter.Font.FontFamily, GallaNor.FontModule.GetCustomFontSize(CalibrationGlobals.DisplayScale))
+        view_controlcontainter.Font = New Drawing.Font(view_controlcontainter.Font.FontFamily, CalneZa.FontModule.GetCustomFontSize(CalibrationGlobals.DisplayScale))
 
         ' Item order must stay split first and tabbed second, since both the selection handler and
         ' UpdateControlContainer read these positions. The "&" accelerator markers are stripped
         ' because a combo box shows them literally.
         view_controlcontainter.Items.Clear()
-        view_controlcontainter.Items.Add(Replace(GallaNor.EvneZa.GetMenuItem(ApplicationModule.SettingsDataSet, "frmMainMenu", CalibrationGlobals.LanguageCode, "view_controlcontainter_splitter", "", Nothing, False), "&", ""))
-        view_controlcontainter.Items.Add(Replace(GallaNor.EvneZa.GetMenuItem(ApplicationModule.SettingsDataSet, "frmMainMenu", CalibrationGlobals.LanguageCode, "view_controlcontainter_tab", "", Nothing, False), "&", ""))
+        view_controlcontainter.Items.Add(Replace(CalneZa.EvneZa.GetMenuItem(ApplicationModule.SettingsDataSet, "frmMainMenu", CalibrationGlobals.LanguageCode, "view_controlcontainter_splitter", "", Nothing, False), "&", ""))
+        view_controlcontainter.Items.Add(Replace(CalneZa.EvneZa.GetMenuItem(ApplicationModule.SettingsDataSet, "frmMainMenu", CalibrationGlobals.LanguageCode, "view_controlcontainter_tab", "", Nothing, False), "&", ""))
 
         ' Must follow the adds above, because it reads Items(0) and Items(1).
         UpdateControlContainer()

@@ -17,7 +17,7 @@ Imports Localization
 Imports MainMenuUi
 Imports MessageDisplay
 Imports DalmeTra
-Imports GallaNor
+Imports CalneZa
 
 Namespace CalibrationFiles
 Partial Module CalibrationLoader
@@ -268,7 +268,7 @@ Partial Module CalibrationLoader
 
         'Carica i dati dalla calibrazione 
         Dim returnvalue As Boolean = False
-        Dim CalTypeData As New OggettoDescrittoreClassFromDatabase
+        Dim CalTypeData As New OggettoDescrittoreClass
         Dim NewNote As String = ""
 
         Dim CurrentDirectoryOfExecution As String
@@ -347,7 +347,7 @@ Partial Module CalibrationLoader
             End If
 
             'lancio recupero riquadro
-            Dim CalTypeData1 As New OggettoDescrittoreClassFromDatabase
+            Dim CalTypeData1 As New OggettoDescrittoreClass
             Dim posizioneworkNM, richiedo As Integer
 
             CalibrationGridHelper.LoadAndVerifyChecksum(NumObjChiamante, CalTypeData1, posizioneworkNM, richiedo, True)
@@ -1293,7 +1293,7 @@ Partial Module CalibrationLoader
                         CalibrationGlobals.SetTableModified(NumObjChiamante, False)
                         CalibrationGridHelper.UpdateNameDateFields(NumObjChiamante)
 
-                        Dim row_cal_par_selezionata_CAL As New OggettoDescrittoreClassFromDatabase
+                        Dim row_cal_par_selezionata_CAL As New OggettoDescrittoreClass
                         ' Checksum verification is asked for only outside comparison mode. In
                         ' comparison mode the checksum page is written into the new table instead.
                         CalibrationGridHelper.LoadAndVerifyChecksum(NumObjChiamante, row_cal_par_selezionata_CAL, posizioneworkNM, richiedo, Not chiamatodaLOADstandard)

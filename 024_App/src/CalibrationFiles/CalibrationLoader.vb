@@ -3,7 +3,7 @@ Imports App.Calibration
 Imports CalibrationEditor
 Imports CalibrationEditorUi
 Imports TalvaLor.Calibration
-Imports GallaNor
+Imports CalneZa
 
 Namespace CalibrationFiles
 Partial Module CalibrationLoader
@@ -53,7 +53,7 @@ Partial Module CalibrationLoader
             ' Objects are 1-based, from 1 to num_oggetti. With zero objects no row matches and the
             ' count stays unchanged.
             For indice As Integer = 1 To CalibrationGlobals.Calibrations(NumObjChiamante).num_oggetti
-                Dim oggetto As OggettoDescrittoreClassFromDatabase = CalibrationGlobals.Calibrations(NumObjChiamante).OGGETTI_ARRAY(indice)
+                Dim oggetto As OggettoDescrittoreClass = CalibrationGlobals.Calibrations(NumObjChiamante).OGGETTI_ARRAY(indice)
                 Dim oggettoFactory As String = oggetto.FactoryName.Trim
                 Dim oggettoVar As String = oggetto.DisplayIdentifierOggetto(CalibrationGlobals.LanguageId + 1).Trim
                 Dim oggettoAsap As String = oggetto.ASAPName.Trim
@@ -107,7 +107,7 @@ Partial Module CalibrationLoader
                 Dim dataValues As String = CStr(dataRows(0)("Values"))
                 Dim Axis_Val() As String = Split(dataValues, ";")
                 For indice As Integer = 1 To CalibrationGlobals.Calibrations(NumObjChiamante).num_oggetti
-                    Dim oggetto As OggettoDescrittoreClassFromDatabase = CalibrationGlobals.Calibrations(NumObjChiamante).OGGETTI_ARRAY(indice)
+                    Dim oggetto As OggettoDescrittoreClass = CalibrationGlobals.Calibrations(NumObjChiamante).OGGETTI_ARRAY(indice)
                     Dim oggettoFactory As String = oggetto.FactoryName.Trim
                     Dim oggettoVar As String = oggetto.DisplayIdentifierOggetto(CalibrationGlobals.LanguageId + 1).Trim
                     Dim oggettoAsap As String = oggetto.ASAPName.Trim
@@ -151,7 +151,7 @@ Partial Module CalibrationLoader
                 Dim dataValues As String = CStr(dataRows(0)("Values"))
                 Dim Axis_Val() As String = Split(dataValues, ";")
                 For indice As Integer = 1 To CalibrationGlobals.Calibrations(NumObjChiamante).num_oggetti
-                    Dim oggetto As OggettoDescrittoreClassFromDatabase = CalibrationGlobals.Calibrations(NumObjChiamante).OGGETTI_ARRAY(indice)
+                    Dim oggetto As OggettoDescrittoreClass = CalibrationGlobals.Calibrations(NumObjChiamante).OGGETTI_ARRAY(indice)
                     ' In this block the factory name and the display identifier of the object are
                     ' compared without trimming. An object name with surrounding spaces therefore
                     ' does not match the trimmed XML key.
@@ -219,7 +219,7 @@ Partial Module CalibrationLoader
                     posizione += bp1Count
                 Next
                 For indice As Integer = 1 To CalibrationGlobals.Calibrations(NumObjChiamante).num_oggetti
-                    Dim oggetto As OggettoDescrittoreClassFromDatabase = CalibrationGlobals.Calibrations(NumObjChiamante).OGGETTI_ARRAY(indice)
+                    Dim oggetto As OggettoDescrittoreClass = CalibrationGlobals.Calibrations(NumObjChiamante).OGGETTI_ARRAY(indice)
                     Dim oggettoFactory As String = oggetto.FactoryName
                     Dim oggettoVar As String = oggetto.DisplayIdentifierOggetto(CalibrationGlobals.LanguageId + 1)
                     Dim oggettoAsap As String = oggetto.ASAPName.Trim
@@ -266,7 +266,7 @@ Partial Module CalibrationLoader
         Dim RiCo As Integer
         Dim Co As Integer
         Dim aggiornamentoautomatico As Boolean = False
-        Dim oggetto As OggettoDescrittoreClassFromDatabase = CalibrationGlobals.Calibrations(NumObjChiamante).OGGETTI_ARRAY(CliXY)
+        Dim oggetto As OggettoDescrittoreClass = CalibrationGlobals.Calibrations(NumObjChiamante).OGGETTI_ARRAY(CliXY)
 
         With oggetto
             Select Case .tipo

@@ -1,4 +1,5 @@
 Imports GallaNor
+Imports CalneZa
 Imports AppState
 Imports App.Calibration
 Imports CalibrationEditor

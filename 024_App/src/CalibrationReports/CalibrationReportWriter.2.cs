@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using DevComponents.AdvTree;
-using GallaNor;
+using CalneZa;
 using static AppState.DeviceRegistry;
 
 namespace CalibrationReports
@@ -462,7 +462,7 @@ namespace CalibrationReports
                                 // rawBytes[0] using QBit as the bit length.
                                 Calibrations[deviceIndex].Leggi_1_valore_per_oggetto(ReadSource.Device, deviceIndex, ref Calibrations[deviceIndex].OGGETTI_ARRAY[objectIndex], ref rawBytes, Calibrations[deviceIndex].Base.Devicename, Calibrations[deviceIndex].Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), readFromDevice);
                                 value = item.riga[2].Scaling.bintoing_edit_bit(rawBytes[0], item.lunghezza_in_bytes.QBit, item.Signed);
-                                line = line + GallaNor.StringModule.FORMATTA_VALORE(value, item.riga[2].Format);
+                                line = line + CalneZa.StringModule.FORMATTA_VALORE(value, item.riga[2].Format);
                                 AddLine(ref lineIndex, ref PrinterNames);
                                 PrinterNames[lineIndex] = line;
                             }
@@ -490,7 +490,7 @@ namespace CalibrationReports
                                     value = item.riga[2].Scaling.Bintoing_X(lowByte, (int)item.BytesSingolaVar, item.Signed);
                                 }
 
-                                line = line + GallaNor.StringModule.FORMATTA_VALORE(value, item.riga[2].Format);
+                                line = line + CalneZa.StringModule.FORMATTA_VALORE(value, item.riga[2].Format);
                                 AddLine(ref lineIndex, ref PrinterNames);
                                 PrinterNames[lineIndex] = line;
                             }
@@ -523,7 +523,7 @@ namespace CalibrationReports
                                 // Limits are not read from the table. They come from
                                 // limiticalcolati, indexed by the type code itself.
                                 value = Calibrations[deviceIndex].limiticalcolati[item.tipo];
-                                line = line + GallaNor.StringModule.FORMATTA_VALORE(value, item.riga[2].Format);
+                                line = line + CalneZa.StringModule.FORMATTA_VALORE(value, item.riga[2].Format);
                                 AddLine(ref lineIndex, ref PrinterNames);
                                 PrinterNames[lineIndex] = line;
                             }
@@ -591,7 +591,7 @@ namespace CalibrationReports
                                 if (item.ThreeD_type)
                                 {
                                     AddLine(ref lineIndex, ref PrinterNames);
-                                    PrinterNames[lineIndex] = label + " - " + item.riga[1].VarName + " :" + GallaNor.StringModule.FORMATTA_VALORE(ValueCalculator.GetZAxisValue(deviceIndex, objectIndex), item.riga[1].Format);
+                                    PrinterNames[lineIndex] = label + " - " + item.riga[1].VarName + " :" + CalneZa.StringModule.FORMATTA_VALORE(ValueCalculator.GetZAxisValue(deviceIndex, objectIndex), item.riga[1].Format);
                                 }
                                 else
                                 {

@@ -32,7 +32,7 @@ namespace CalibrationReports
             double scaledValue;
             string textValue = "";
             string binaryText = "";
-            GallaNor.OggettoDescrittoreClassFromDatabase descriptor = AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].OGGETTI_ARRAY[objectIndex];
+            CalneZa.OggettoDescrittoreClass descriptor = AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].OGGETTI_ARRAY[objectIndex];
             ///======== I FILTRI
             string filterText = "";
             // Factory name, name and description are joined with zPlpZ6LO5f between them, so a
@@ -41,19 +41,19 @@ namespace CalibrationReports
             {
                 if (Operators.CompareString(filterText, "", false) != 0)
                     filterText = filterText + zPlpZ6LO5f;
-                filterText = filterText + ((GallaNor.OggettoDescrittoreClass)descriptor).FactoryName;
+                filterText = filterText + ((CalneZa.OggettoDescrittoreClass)descriptor).FactoryName;
             }
             if (filterOnName)
             {
                 if (Operators.CompareString(filterText, "", false) != 0)
                     filterText = filterText + zPlpZ6LO5f;
-                filterText = filterText + ((GallaNor.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)];
+                filterText = filterText + ((CalneZa.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)];
             }
             if (filterOnDescription)
             {
                 if (Operators.CompareString(filterText, "", false) != 0)
                     filterText = filterText + zPlpZ6LO5f;
-                filterText = filterText + ((GallaNor.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)];
+                filterText = filterText + ((CalneZa.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)];
             }
             // An entry passes only if each of the three upper-case filter terms is empty or found,
             // case-sensitively, in the upper-cased joined text; so the terms must already be upper
@@ -63,9 +63,9 @@ namespace CalibrationReports
             if (variabile_valida)
             {
                 // Types that fall through to an empty case, or are not listed, add no row.
-                switch (((GallaNor.OggettoDescrittoreClass)descriptor).tipo)
+                switch (((CalneZa.OggettoDescrittoreClass)descriptor).tipo)
                 {
-                    case (short)GallaNor.eTipoVar.daText:
+                    case (short)CalneZa.eTipoVar.daText:
                         if (includeSingleValues)
                         {
                             // The new row is added with 1 in its first column before the other
@@ -77,10 +77,10 @@ namespace CalibrationReports
                             });
                             // Every free text is passed through PULISCI_STRINGA_PER_XML before it
                             // goes into the table, since the table may be written out as XML.
-                            r["GroupID"] = GallaNor.StringModule.PULISCI_STRINGA_PER_XML(groupId);
-                            r["FactoryName"] = GallaNor.StringModule.PULISCI_STRINGA_PER_XML(((GallaNor.OggettoDescrittoreClass)descriptor).FactoryName);
-                            r["VarName"] = GallaNor.StringModule.PULISCI_STRINGA_PER_XML(((GallaNor.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
-                            r["Desc"] = GallaNor.StringModule.PULISCI_STRINGA_PER_XML(((GallaNor.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
+                            r["GroupID"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(groupId);
+                            r["FactoryName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).FactoryName);
+                            r["VarName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
+                            r["Desc"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
                             // Text entries have no range, unit or scaling, so these fields stay
                             // empty and Var_ItemSize is left unset.
                             r["Var_MinEdit"] = "";
@@ -90,146 +90,146 @@ namespace CalibrationReports
                             r["Var_Unit"] = "";
                             r["Var_Scaling"] = "";
                             r["Var_Signed"] = false;
-                            r["Exportable"] = ((GallaNor.OggettoDescrittoreClass)descriptor).Exportable;
-                            r["Notes"] = GallaNor.StringModule.PULISCI_STRINGA_PER_XML(((GallaNor.OggettoDescrittoreClass)descriptor).Notes);
+                            r["Exportable"] = ((CalneZa.OggettoDescrittoreClass)descriptor).Exportable;
+                            r["Notes"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).Notes);
                             textValue = "";
                             // The text read reports success through readOk, and forceRead is
                             // passed on so a value already read (GiaLetto) can be read again when
                             // the caller asks for it.
-                            readOk = ObjectReader.u0qHEIwoIp(deviceIndex, ((GallaNor.OggettoDescrittoreClass)descriptor).byte_inizio.QByte, ((GallaNor.OggettoDescrittoreClass)descriptor).lunghezza_in_bytes.QByte, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.Devicename, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), ref textValue, ref binaryText, ((GallaNor.OggettoDescrittoreClass)descriptor).GiaLetto, forceRead);
-                            r["Var_Value"] = GallaNor.StringModule.PULISCI_STRINGA_PER_XML(textValue);
+                            readOk = ObjectReader.u0qHEIwoIp(deviceIndex, ((CalneZa.OggettoDescrittoreClass)descriptor).byte_inizio.QByte, ((CalneZa.OggettoDescrittoreClass)descriptor).lunghezza_in_bytes.QByte, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.Devicename, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), ref textValue, ref binaryText, ((CalneZa.OggettoDescrittoreClass)descriptor).GiaLetto, forceRead);
+                            r["Var_Value"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(textValue);
                             r["Var_BinValue"] = binaryText;
                         }
                         break;
                     /// =============MULTIVALORI (solo una parte dei vari array)
-                    case (short)GallaNor.eTipoVar.daTextVetApertoUnicaRiga:
-                    case (short)GallaNor.eTipoVar.daTextVetChiusoUnicaRiga:
+                    case (short)CalneZa.eTipoVar.daTextVetApertoUnicaRiga:
+                    case (short)CalneZa.eTipoVar.daTextVetChiusoUnicaRiga:
                         break;
                     /// =================================== VARIABILE BIT
-                    case (short)GallaNor.eTipoVar.BitVar:
+                    case (short)CalneZa.eTipoVar.BitVar:
                         if (includeSingleValues)
                         {
                             DataRow r = dataSet.Tables["CalibrationValues"].Rows.Add(new object[]
                             {
                             1
                             });
-                            r["GroupID"] = GallaNor.StringModule.PULISCI_STRINGA_PER_XML(groupId);
-                            r["FactoryName"] = GallaNor.StringModule.PULISCI_STRINGA_PER_XML(((GallaNor.OggettoDescrittoreClass)descriptor).FactoryName);
-                            r["VarName"] = GallaNor.StringModule.PULISCI_STRINGA_PER_XML(((GallaNor.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
-                            r["Desc"] = GallaNor.StringModule.PULISCI_STRINGA_PER_XML(((GallaNor.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
+                            r["GroupID"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(groupId);
+                            r["FactoryName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).FactoryName);
+                            r["VarName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
+                            r["Desc"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
                             // Bit entries format their limits with the row's own format and ignore
                             // useMaxFormat; only the current value honours it.
-                            r["Var_MinEdit"] = Strings.Trim(GallaNor.StringModule.FORMATTA_VALORE(((GallaNor.RigaClass)descriptor.riga[2]).MinEdit, ((GallaNor.RigaClass)descriptor.riga[2]).Format));
+                            r["Var_MinEdit"] = Strings.Trim(CalneZa.StringModule.FORMATTA_VALORE(((CalneZa.RigaClass)descriptor.riga[2]).MinEdit, ((CalneZa.RigaClass)descriptor.riga[2]).Format));
                             r["Var_Value"] = "";
                             r["Var_BinValue"] = "";
-                            r["Var_MaxEdit"] = Strings.Trim(GallaNor.StringModule.FORMATTA_VALORE(((GallaNor.RigaClass)descriptor.riga[2]).MaxEdit, ((GallaNor.RigaClass)descriptor.riga[2]).Format));
-                            r["Var_Unit"] = GallaNor.StringModule.PULISCI_STRINGA_PER_XML(((GallaNor.RigaClass)descriptor.riga[2]).Unita);
+                            r["Var_MaxEdit"] = Strings.Trim(CalneZa.StringModule.FORMATTA_VALORE(((CalneZa.RigaClass)descriptor.riga[2]).MaxEdit, ((CalneZa.RigaClass)descriptor.riga[2]).Format));
+                            r["Var_Unit"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.RigaClass)descriptor.riga[2]).Unita);
                             r["Var_Scaling"] = descriptor.riga[2].Scaling.Show("", "; ");
-                            r["Var_Signed"] = ((GallaNor.OggettoDescrittoreClass)descriptor).Signed;
-                            r["Var_ItemSize"] = ((GallaNor.OggettoDescrittoreClass)descriptor).BytesSingolaVar;
-                            r["Exportable"] = ((GallaNor.OggettoDescrittoreClass)descriptor).Exportable;
-                            r["Notes"] = GallaNor.StringModule.PULISCI_STRINGA_PER_XML(((GallaNor.OggettoDescrittoreClass)descriptor).Notes);
+                            r["Var_Signed"] = ((CalneZa.OggettoDescrittoreClass)descriptor).Signed;
+                            r["Var_ItemSize"] = ((CalneZa.OggettoDescrittoreClass)descriptor).BytesSingolaVar;
+                            r["Exportable"] = ((CalneZa.OggettoDescrittoreClass)descriptor).Exportable;
+                            r["Notes"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).Notes);
                             // The read updates the descriptor held in OGGETTI_ARRAY by reference,
                             // not the local copy of the reference taken above.
                             AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Leggi_1_valore_per_oggetto(ReadSource.gKjr1kAC8O, deviceIndex, ref AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].OGGETTI_ARRAY[objectIndex], ref rawBytes, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.Devicename, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), forceRead);
                             // Only the first raw byte is used for a bit entry; its bit count comes
                             // from QBit, not from the byte length.
-                            scaledValue = descriptor.riga[2].Scaling.bintoing_edit_bit((uint)rawBytes[0], ((GallaNor.OggettoDescrittoreClass)descriptor).lunghezza_in_bytes.QBit, ((GallaNor.OggettoDescrittoreClass)descriptor).Signed);
-                            r["Var_Value"] = GallaNor.StringModule.FORMATTA_VALORE(scaledValue, ResolveFormat(useMaxFormat, ((GallaNor.RigaClass)descriptor.riga[2]).Format));
+                            scaledValue = descriptor.riga[2].Scaling.bintoing_edit_bit((uint)rawBytes[0], ((CalneZa.OggettoDescrittoreClass)descriptor).lunghezza_in_bytes.QBit, ((CalneZa.OggettoDescrittoreClass)descriptor).Signed);
+                            r["Var_Value"] = CalneZa.StringModule.FORMATTA_VALORE(scaledValue, ResolveFormat(useMaxFormat, ((CalneZa.RigaClass)descriptor.riga[2]).Format));
                             // The raw byte goes into the table as a number, while the numeric case
                             // stores the raw value as text.
                             r["Var_BinValue"] = rawBytes[0];
                         }
                         break;
                     /// =================================== VARIABILE NUMERICA
-                    case (short)GallaNor.eTipoVar.NumericVar:
+                    case (short)CalneZa.eTipoVar.NumericVar:
                         if (includeSingleValues)
                         {
                             DataRow r = dataSet.Tables["CalibrationValues"].Rows.Add(new object[]
                             {
                             1
                             });
-                            r["GroupID"] = GallaNor.StringModule.PULISCI_STRINGA_PER_XML(groupId);
-                            r["FactoryName"] = GallaNor.StringModule.PULISCI_STRINGA_PER_XML(((GallaNor.OggettoDescrittoreClass)descriptor).FactoryName);
-                            r["VarName"] = GallaNor.StringModule.PULISCI_STRINGA_PER_XML(((GallaNor.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
-                            r["Desc"] = GallaNor.StringModule.PULISCI_STRINGA_PER_XML(((GallaNor.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
-                            r["Var_MinEdit"] = Strings.Trim(GallaNor.StringModule.FORMATTA_VALORE(((GallaNor.RigaClass)descriptor.riga[2]).MinEdit, ResolveFormat(useMaxFormat, ((GallaNor.RigaClass)descriptor.riga[2]).Format)));
+                            r["GroupID"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(groupId);
+                            r["FactoryName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).FactoryName);
+                            r["VarName"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DisplayIdentifierOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
+                            r["Desc"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).DescrizioneOggetto[checked(AppState.DeviceRegistry.MCQBWh6cqM + 1)]);
+                            r["Var_MinEdit"] = Strings.Trim(CalneZa.StringModule.FORMATTA_VALORE(((CalneZa.RigaClass)descriptor.riga[2]).MinEdit, ResolveFormat(useMaxFormat, ((CalneZa.RigaClass)descriptor.riga[2]).Format)));
                             r["Var_Value"] = "";
                             r["Var_BinValue"] = "";
-                            r["Var_MaxEdit"] = Strings.Trim(GallaNor.StringModule.FORMATTA_VALORE(((GallaNor.RigaClass)descriptor.riga[2]).MaxEdit, ResolveFormat(useMaxFormat, ((GallaNor.RigaClass)descriptor.riga[2]).Format)));
-                            r["Var_Unit"] = GallaNor.StringModule.PULISCI_STRINGA_PER_XML(((GallaNor.RigaClass)descriptor.riga[2]).Unita);
+                            r["Var_MaxEdit"] = Strings.Trim(CalneZa.StringModule.FORMATTA_VALORE(((CalneZa.RigaClass)descriptor.riga[2]).MaxEdit, ResolveFormat(useMaxFormat, ((CalneZa.RigaClass)descriptor.riga[2]).Format)));
+                            r["Var_Unit"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.RigaClass)descriptor.riga[2]).Unita);
                             r["Var_Scaling"] = descriptor.riga[2].Scaling.Show("", "; ");
-                            r["Var_Signed"] = ((GallaNor.OggettoDescrittoreClass)descriptor).Signed;
-                            r["Var_ItemSize"] = ((GallaNor.OggettoDescrittoreClass)descriptor).BytesSingolaVar;
-                            r["Exportable"] = ((GallaNor.OggettoDescrittoreClass)descriptor).Exportable;
-                            r["Notes"] = GallaNor.StringModule.PULISCI_STRINGA_PER_XML(((GallaNor.OggettoDescrittoreClass)descriptor).Notes);
+                            r["Var_Signed"] = ((CalneZa.OggettoDescrittoreClass)descriptor).Signed;
+                            r["Var_ItemSize"] = ((CalneZa.OggettoDescrittoreClass)descriptor).BytesSingolaVar;
+                            r["Exportable"] = ((CalneZa.OggettoDescrittoreClass)descriptor).Exportable;
+                            r["Notes"] = CalneZa.StringModule.PULISCI_STRINGA_PER_XML(((CalneZa.OggettoDescrittoreClass)descriptor).Notes);
                             AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Leggi_1_valore_per_oggetto(ReadSource.gKjr1kAC8O, deviceIndex, ref AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].OGGETTI_ARRAY[objectIndex], ref rawBytes, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.Devicename, AppState.DeviceRegistry.fpFBJAFkUD[deviceIndex].Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), forceRead);
                             // Always four bytes are decoded, whatever the item size; the bytes
                             // past the item's length are whatever the read left in rawBytes, which
                             // is why single-byte values are narrowed below.
                             rawValue = System.BitConverter.ToUInt32(rawBytes, 0);
-                            if (((GallaNor.OggettoDescrittoreClass)descriptor).BytesSingolaVar >= 2)
-                                scaledValue = descriptor.riga[2].Scaling.Bintoing_X(rawValue, (int)((GallaNor.OggettoDescrittoreClass)descriptor).BytesSingolaVar, ((GallaNor.OggettoDescrittoreClass)descriptor).Signed);
+                            if (((CalneZa.OggettoDescrittoreClass)descriptor).BytesSingolaVar >= 2)
+                                scaledValue = descriptor.riga[2].Scaling.Bintoing_X(rawValue, (int)((CalneZa.OggettoDescrittoreClass)descriptor).BytesSingolaVar, ((CalneZa.OggettoDescrittoreClass)descriptor).Signed);
                             else
                             {
                                 // Single-byte values keep only the low byte of the four read; the
                                 // checked cast throws OverflowException if any higher byte is
                                 // non-zero, instead of quietly truncating.
                                 byteValue = checked((byte)rawValue);
-                                scaledValue = descriptor.riga[2].Scaling.Bintoing_X((ulong)byteValue, (int)((GallaNor.OggettoDescrittoreClass)descriptor).BytesSingolaVar, ((GallaNor.OggettoDescrittoreClass)descriptor).Signed);
+                                scaledValue = descriptor.riga[2].Scaling.Bintoing_X((ulong)byteValue, (int)((CalneZa.OggettoDescrittoreClass)descriptor).BytesSingolaVar, ((CalneZa.OggettoDescrittoreClass)descriptor).Signed);
                             }
-                            r["Var_Value"] = GallaNor.StringModule.FORMATTA_VALORE(scaledValue, ResolveFormat(useMaxFormat, ((GallaNor.RigaClass)descriptor.riga[2]).Format));
+                            r["Var_Value"] = CalneZa.StringModule.FORMATTA_VALORE(scaledValue, ResolveFormat(useMaxFormat, ((CalneZa.RigaClass)descriptor.riga[2]).Format));
                             r["Var_BinValue"] = rawValue.ToString();
                         }
                         break;
                     /// =========================================== VETTORI BIT (apertura o chiusura di varie righe)
-                    case (short)GallaNor.eTipoVar.databitVetAperto:
-                    case (short)GallaNor.eTipoVar.databitVetChiuso:
+                    case (short)CalneZa.eTipoVar.databitVetAperto:
+                    case (short)CalneZa.eTipoVar.databitVetChiuso:
                         // Bit arrays, open or closed, are gated by includeOpenArrays alone, not by
                         // includeClosedArrays.
                         if (includeOpenArrays)
                             gmjpxe3sek(dataSet, deviceIndex, objectIndex, groupId, useMaxFormat);
                         break;
                     /// ======VETTORI (apertura o chiusura di varie righe)
-                    case (short)GallaNor.eTipoVar.dataVetAperto:
-                    case (short)GallaNor.eTipoVar.dataMatrice:
-                    case (short)GallaNor.eTipoVar.databyteVet4ValoriFissiChiuso:
-                    case (short)GallaNor.eTipoVar.databit4ValoriFissiChiuso:
-                    case (short)GallaNor.eTipoVar.BitVetChiuso_4_valori_fissi:
-                    case (short)GallaNor.eTipoVar.NumVetChiuso_4_valori_fissi:
-                    case (short)GallaNor.eTipoVar.Numeric2DArray:
-                    case (short)GallaNor.eTipoVar.databitMatrice:
+                    case (short)CalneZa.eTipoVar.dataVetAperto:
+                    case (short)CalneZa.eTipoVar.dataMatrice:
+                    case (short)CalneZa.eTipoVar.databyteVet4ValoriFissiChiuso:
+                    case (short)CalneZa.eTipoVar.databit4ValoriFissiChiuso:
+                    case (short)CalneZa.eTipoVar.BitVetChiuso_4_valori_fissi:
+                    case (short)CalneZa.eTipoVar.NumVetChiuso_4_valori_fissi:
+                    case (short)CalneZa.eTipoVar.Numeric2DArray:
+                    case (short)CalneZa.eTipoVar.databitMatrice:
                         if (includeOpenArrays)
                             gmjpxe3sek(dataSet, deviceIndex, objectIndex, groupId, useMaxFormat);
                         break;
                     // These types are gated by includeClosedArrays, while their counterparts above
                     // are gated by includeOpenArrays.
-                    case (short)GallaNor.eTipoVar.dataVetChiuso:
-                    case (short)GallaNor.eTipoVar.dataMatriceChiusa:
-                    case (short)GallaNor.eTipoVar.databyteVet4ValoriFissiAperto:
-                    case (short)GallaNor.eTipoVar.databit4ValoriFissiAperto:
-                    case (short)GallaNor.eTipoVar.BitVetAperto_4_valori_fissi:
-                    case (short)GallaNor.eTipoVar.NumVetAperto_4_valori_fissi:
-                    case (short)GallaNor.eTipoVar.Numeric2DArrayChiuso:
-                    case (short)GallaNor.eTipoVar.databitMatriceChiusa:
+                    case (short)CalneZa.eTipoVar.dataVetChiuso:
+                    case (short)CalneZa.eTipoVar.dataMatriceChiusa:
+                    case (short)CalneZa.eTipoVar.databyteVet4ValoriFissiAperto:
+                    case (short)CalneZa.eTipoVar.databit4ValoriFissiAperto:
+                    case (short)CalneZa.eTipoVar.BitVetAperto_4_valori_fissi:
+                    case (short)CalneZa.eTipoVar.NumVetAperto_4_valori_fissi:
+                    case (short)CalneZa.eTipoVar.Numeric2DArrayChiuso:
+                    case (short)CalneZa.eTipoVar.databitMatriceChiusa:
                         if (includeClosedArrays)
                             gmjpxe3sek(dataSet, deviceIndex, objectIndex, groupId, useMaxFormat);
                         break;
                     ///  ====VETTORIALI della RIGA 2 (quando sono APERTI)
-                    case (short)GallaNor.eTipoVar.databytevetApertoRiga2per_ETICHETTE_LISTA_VET_APERTO:
-                    case (short)GallaNor.eTipoVar.databitvetApertoRiga2da_ETICHETTE_LISTA_VET_APERTO:
-                    case (short)GallaNor.eTipoVar.databyteApertoNo_ETICHETTE_LISTA_VET_APERTO:
-                    case (short)GallaNor.eTipoVar.databitApertoNo_ETICHETTE_LISTA_VET_APERTO:
+                    case (short)CalneZa.eTipoVar.databytevetApertoRiga2per_ETICHETTE_LISTA_VET_APERTO:
+                    case (short)CalneZa.eTipoVar.databitvetApertoRiga2da_ETICHETTE_LISTA_VET_APERTO:
+                    case (short)CalneZa.eTipoVar.databyteApertoNo_ETICHETTE_LISTA_VET_APERTO:
+                    case (short)CalneZa.eTipoVar.databitApertoNo_ETICHETTE_LISTA_VET_APERTO:
                         break;
                     // Union types add nothing to the report.
-                    case (short)GallaNor.eTipoVar.UNION_2x8bits:
-                    case (short)GallaNor.eTipoVar.UNION_4x8bits:
-                    case (short)GallaNor.eTipoVar.UNION_2x8bits2valfissiunvet:
-                    case (short)GallaNor.eTipoVar.UNION_4x8bits4valfissiunvet:
-                    case (short)GallaNor.eTipoVar.UNION_2x8bits2valfissiunvet_nobit:
-                    case (short)GallaNor.eTipoVar.UNION_4x8bits4valfissiunvet_nobit:
-                    case (short)GallaNor.eTipoVar.UNION_Floatx4Int16x8:
-                    case (short)GallaNor.eTipoVar.UNION_Floatx4Int16x8Float:
+                    case (short)CalneZa.eTipoVar.UNION_2x8bits:
+                    case (short)CalneZa.eTipoVar.UNION_4x8bits:
+                    case (short)CalneZa.eTipoVar.UNION_2x8bits2valfissiunvet:
+                    case (short)CalneZa.eTipoVar.UNION_4x8bits4valfissiunvet:
+                    case (short)CalneZa.eTipoVar.UNION_2x8bits2valfissiunvet_nobit:
+                    case (short)CalneZa.eTipoVar.UNION_4x8bits4valfissiunvet_nobit:
+                    case (short)CalneZa.eTipoVar.UNION_Floatx4Int16x8:
+                    case (short)CalneZa.eTipoVar.UNION_Floatx4Int16x8Float:
                         break;
                 }
             }

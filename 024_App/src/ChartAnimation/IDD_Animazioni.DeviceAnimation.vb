@@ -11,6 +11,7 @@ Imports CalibrationEditor2
 Imports ChartLayoutHelpers
 Imports ChartVisibilityHelpers
 Imports GallaNor
+Imports CalneZa
 Imports FeatureAccess
 
 Namespace ChartAnimation

@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 
 
 Imports DevComponents.AdvTree
@@ -80,11 +80,11 @@ Partial Public Class CalibC
                 'ctrl click
 
 
-                Dim elenco_cords As New List(Of GallaNor.EvneZa.GridBPsIndexes)
+                Dim elenco_cords As New List(Of CalneZa.EvneZa.GridBPsIndexes)
 
                 AppState.CalibrationGlobals.CalibrationMenus(indice_finestra).Grid_Filter.GetSelectedCells(elenco_cords)
 
-                Dim tmp_cord As GallaNor.EvneZa.GridBPsIndexes
+                Dim tmp_cord As CalneZa.EvneZa.GridBPsIndexes
                 Dim trovato As Boolean
 
                 trovato = False
@@ -103,7 +103,7 @@ Partial Public Class CalibC
                 Next
 
                 If trovato = False Then
-                    Dim tmp_cord2 As GallaNor.EvneZa.GridBPsIndexes
+                    Dim tmp_cord2 As CalneZa.EvneZa.GridBPsIndexes
                     tmp_cord2.Bp2Index_Base1 = attuale_gr + extern_current_z_index
                     tmp_cord2.Bp1Index_Base1 = attuale_gc + extern_current_x_index
 
@@ -275,10 +275,10 @@ Partial Public Class CalibC
         Dim testo As String
         testo = Me.Build2dHitDescription(e, Me.StripGrafico.HitTest(e.X, e.Y))
 
-        CType(Me.StripGrafico.Charts(0).Axis(Nevron.Chart.StandardAxis.PrimaryX).ConstLines(indice), Nevron.Chart.NAxisMarker).StrokeStyle.Color = GallaNor.FormAndControlModule.GetNETColorFromInt(CalibrationEditor.ApplicationModule.GraphSettings.currentvalue_color)
+        CType(Me.StripGrafico.Charts(0).Axis(Nevron.Chart.StandardAxis.PrimaryX).ConstLines(indice), Nevron.Chart.NAxisMarker).StrokeStyle.Color = CalneZa.FormAndControlModule.GetNETColorFromInt(CalibrationEditor.ApplicationModule.GraphSettings.currentvalue_color)
         CType(Me.StripGrafico.Charts(0).Axis(Nevron.Chart.StandardAxis.PrimaryX).ConstLines(indice), Nevron.Chart.NAxisMarker).StrokeStyle.Width = New Nevron.GraphicsCore.NLength(3)
 
-        Me.StripGrafico.Charts(0).Axis(Nevron.Chart.StandardAxis.PrimaryX).ConstLines(indice).FillStyle = New Nevron.GraphicsCore.NColorFillStyle(New Nevron.GraphicsCore.NArgbColor(125, GallaNor.FormAndControlModule.GetNETColorFromInt(CalibrationEditor.ApplicationModule.GraphSettings.currentvalue_color)))
+        Me.StripGrafico.Charts(0).Axis(Nevron.Chart.StandardAxis.PrimaryX).ConstLines(indice).FillStyle = New Nevron.GraphicsCore.NColorFillStyle(New Nevron.GraphicsCore.NArgbColor(125, CalneZa.FormAndControlModule.GetNETColorFromInt(CalibrationEditor.ApplicationModule.GraphSettings.currentvalue_color)))
 
     End Sub
 
@@ -332,11 +332,11 @@ Partial Public Class CalibC
                         ' moves the column and keeps the current row. Any other value leaves the
                         ' cell unchanged.
                         Select Case AppState.CalibrationGlobals.Calibrations(indice_finestra).OGGETTI_ARRAY(indice_oggetto).StripRC
-                            Case GallaNor.StripRCEnum.StripRow
+                            Case CalneZa.StripRCEnum.StripRow
                                 Me.Grid_Filter.SetCurrentCellCoordinates(indice_oggetto, basefilterrow + i, gc)
-                            Case GallaNor.StripRCEnum.Both
+                            Case CalneZa.StripRCEnum.Both
                                 Me.Grid_Filter.SetCurrentCellCoordinates(indice_oggetto, basefilterrow + i, gc)
-                            Case GallaNor.StripRCEnum.StripCol
+                            Case CalneZa.StripRCEnum.StripCol
                                 Me.Grid_Filter.SetCurrentCellCoordinates(indice_oggetto, gr, basefiltercol + i)
                         End Select
                         Exit For
@@ -572,7 +572,7 @@ Partial Public Class CalibC
                 textintree = nodo_corrente.Cells(0).Text
                 Dim calcosize As System.Drawing.SizeF
                 Dim objectwidth As Integer
-                calcosize = GallaNor.StringModule.DimensionestringaGenerico(Me.CreateGraphics, textintree, nodo_corrente.Style.Font)
+                calcosize = CalneZa.StringModule.DimensionestringaGenerico(Me.CreateGraphics, textintree, nodo_corrente.Style.Font)
                 ' For example, a cell left of 36 and a text width of 120.4 gives 20 + 36 + 120 =
                 ' 176. Convert.ToInt32 rounds halves to even.
                 objectwidth = 20 + nodo_corrente.Cells(0).Bounds.Left + Convert.ToInt32(calcosize.Width)
@@ -585,7 +585,7 @@ Partial Public Class CalibC
                 textintree = nodo_corrente.Cells(0).Text
                 Dim calcosize As System.Drawing.SizeF
                 Dim objectwidth As Integer
-                calcosize = GallaNor.StringModule.DimensionestringaGenerico(Me.CreateGraphics, textintree, nodo_corrente.Style.Font)
+                calcosize = CalneZa.StringModule.DimensionestringaGenerico(Me.CreateGraphics, textintree, nodo_corrente.Style.Font)
                 objectwidth = 20 + nodo_corrente.Cells(0).Bounds.Left + Convert.ToInt32(calcosize.Width)
                 If objectwidth > maxiclient_x Then
                     maxiclient_x = objectwidth

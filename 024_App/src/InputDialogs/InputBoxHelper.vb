@@ -1,7 +1,7 @@
 Namespace InputDialogs
 Module InputBoxHelper
     Function ShowInputBox(ByVal prompt_var As String, ByVal titolo As String, ByVal note As String, ByVal default_var As String, ByRef cancel As Boolean, Optional ByVal multiline As Boolean = False, Optional ByVal mode As Boolean = False) As String
-        Dim i As New GallaNor.FrmCustomInputBox
+        Dim i As New CalneZa.FrmCustomInputBox
         Dim outval As String
 
         With i.frmCustomInputBox_var

@@ -51,25 +51,25 @@ Module MainMenuManager
     Public Sub SetMenuTooltip(ByVal formname As String, ByVal button As DevComponents.DotNetBar.ButtonItem, ByVal suffix_tooltip As String)
         ' The button's Tag is the lookup key. Any '&' is removed from the looked-up text before
         ' the suffix is appended.
-        button.Tooltip = Replace(GallaNor.EvneZa.GetMenuItem(CalibrationEditor.ApplicationModule.SettingsDataSet, formname, LanguageCode, button.Tag, ""), "&", "") & suffix_tooltip
+        button.Tooltip = Replace(CalneZa.EvneZa.GetMenuItem(CalibrationEditor.ApplicationModule.SettingsDataSet, formname, LanguageCode, button.Tag, ""), "&", "") & suffix_tooltip
     End Sub
     '-------------------------------------------------------------------
     Public Sub SetMenuText(ByVal formname As String, ByVal button As DevComponents.DotNetBar.ButtonItem)
         ' This is the same lookup as the tooltip, with '&' removed. The ToolStrip helpers below
         ' keep the text as returned, where Windows Forms reads '&' as an access-key marker.
-        button.Text = Replace(GallaNor.EvneZa.GetMenuItem(CalibrationEditor.ApplicationModule.SettingsDataSet, formname, LanguageCode, button.Tag, ""), "&", "")
+        button.Text = Replace(CalneZa.EvneZa.GetMenuItem(CalibrationEditor.ApplicationModule.SettingsDataSet, formname, LanguageCode, button.Tag, ""), "&", "")
     End Sub
     '-------------------------------------------------------------------
     Public Sub LocalizeDropDownButton(ByVal formname As String, ByVal button As System.Windows.Forms.ToolStripDropDownButton)
-        button.Text = GallaNor.EvneZa.GetMenuItem(CalibrationEditor.ApplicationModule.SettingsDataSet, formname, LanguageCode, button.Tag, "")
+        button.Text = CalneZa.EvneZa.GetMenuItem(CalibrationEditor.ApplicationModule.SettingsDataSet, formname, LanguageCode, button.Tag, "")
     End Sub
     '-------------------------------------------------------------------
     Public Sub LocalizeMenuItem(ByVal formname As String, ByVal button As System.Windows.Forms.ToolStripMenuItem)
-        button.Text = GallaNor.EvneZa.GetMenuItem(CalibrationEditor.ApplicationModule.SettingsDataSet, formname, LanguageCode, button.Tag, "")
+        button.Text = CalneZa.EvneZa.GetMenuItem(CalibrationEditor.ApplicationModule.SettingsDataSet, formname, LanguageCode, button.Tag, "")
     End Sub
     '-------------------------------------------------------------------
     Public Sub LocalizeToolButton(ByVal formname As String, ByVal button As System.Windows.Forms.ToolStripButton)
-        button.Text = GallaNor.EvneZa.GetMenuItem(CalibrationEditor.ApplicationModule.SettingsDataSet, formname, LanguageCode, button.Tag, "")
+        button.Text = CalneZa.EvneZa.GetMenuItem(CalibrationEditor.ApplicationModule.SettingsDataSet, formname, LanguageCode, button.Tag, "")
     End Sub
     '-------------------------------------------------------------------
     Public Sub ChangeLanguage(ByVal numerolingua As Integer)
@@ -92,7 +92,7 @@ Module MainMenuManager
         Call LocalizeMainMenu()
 
         Call UpdateMainMenuState()
-        Call GallaNor.EvneZa.Carico_lingua_form(CalibrationEditor.ApplicationModule.SettingsDataSet, LanguageCode, My.Forms.MainWindow, My.Forms.MainWindow.Name, False)
+        Call CalneZa.EvneZa.Carico_lingua_form(CalibrationEditor.ApplicationModule.SettingsDataSet, LanguageCode, My.Forms.MainWindow, My.Forms.MainWindow.Name, False)
         Call CalibrationEditor.ApplicationModule.UpdateStatusBarUser()
 
         ' Only non-reference calibrations whose editor form is loaded have menus to translate.
@@ -100,7 +100,7 @@ Module MainMenuManager
             If (CalibrationGlobals.Calibrations(I).ReferenceCalibrationType = False) Then
                 If (CalibrationGlobals.Calibrations(I).FormLoaded = True) Then
                     Call LocalizeCalibrationMenu(I)
-                    Call GallaNor.EvneZa.Carico_lingua_form(CalibrationEditor.ApplicationModule.SettingsDataSet, CalibrationGlobals.LanguageCode, CalibrationGlobals.CalibrationMenus(I), CalibrationGlobals.CalibrationMenus(I).Name, False)
+                    Call CalneZa.EvneZa.Carico_lingua_form(CalibrationEditor.ApplicationModule.SettingsDataSet, CalibrationGlobals.LanguageCode, CalibrationGlobals.CalibrationMenus(I), CalibrationGlobals.CalibrationMenus(I).Name, False)
                 End If
             End If
         Next

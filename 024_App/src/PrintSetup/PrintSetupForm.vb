@@ -1,5 +1,5 @@
 Imports DorroLio
-Imports GallaNor
+Imports CalneZa
 Imports ReportOutput
 Imports ReportOutput.PrintModule
 Imports DescriptorReader.DescriptorLookup

@@ -22,10 +22,10 @@ Module VBGeneric
 
 
     Public Function IsCoolerCodeValid(ByVal code As String) As Boolean
-        Dim c As Byte() = GallaNor.BriraLix.cooler
+        Dim c As Byte() = CalneZa.BriraLix.cooler
         ' Only the first 100 bytes are decoded as ASCII and cleaned before an exact,
         ' case-sensitive match; a shorter stored buffer makes GetString throw.
-        Return (code = GallaNor.StringModule.PULISCI_STRINGA(System.Text.Encoding.ASCII.GetString(c, 0, 100)))
+        Return (code = CalneZa.StringModule.PULISCI_STRINGA(System.Text.Encoding.ASCII.GetString(c, 0, 100)))
     End Function
 End Module
 End Namespace

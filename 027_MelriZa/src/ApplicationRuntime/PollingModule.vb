@@ -1,7 +1,8 @@
 Imports DorroLio
 Imports RemoteDeviceManagementStartStop
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
+Imports EvneZa = CalneZa.EvneZa
 Imports DevComponents.DotNetBar
 Imports ECTSCLibrary
 Imports Nevron.Chart

@@ -14,7 +14,7 @@ Module CalibrationLoader
                               ByVal NomeDevice As String,
                               ByVal DescriptorCategory As Integer,
                               ByVal selected_table As Integer,
-                              ByRef CalibrationInfoType As GallaNor.CalibrationInfoType,
+                              ByRef CalibrationInfoType As CalneZa.CalibrationInfoType,
                               ByVal DatabaseName As String)
         Dim MsgRetValue As MsgBoxResult
         Dim IndirizzoAssolutoAppoggioWW As Int64
@@ -113,7 +113,7 @@ Module CalibrationLoader
                                                                                                             CalibrationInfoType.num_bytes_tabella) Then Exit Sub
 
         'Check parola Write Only------------------------------------------------------------------
-        CalibrationInfoType.Parola_richiesta = AppContext.AppContext.Channels(0).BRISATIXCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(editableRows(selected_table - 1), Filename, GallaNor.EvneZa.ContenutoCampoStpp(CalibrationInfoType.ContenutoCampoMapDcp), Not (CalibrationInfoType.ContenutoCampoPerAperturaMappa = ""), CalibrationInfoType.IndirizzoAssolutoWwTab1)
+        CalibrationInfoType.Parola_richiesta = AppContext.AppContext.Channels(0).BRISATIXCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(editableRows(selected_table - 1), Filename, CalneZa.EvneZa.ContenutoCampoStpp(CalibrationInfoType.ContenutoCampoMapDcp), Not (CalibrationInfoType.ContenutoCampoPerAperturaMappa = ""), CalibrationInfoType.IndirizzoAssolutoWwTab1)
         If CalibrationInfoType.Parola_richiesta Then
             ' A password is required but its address is unreadable: message 32 is shown and
             ' loading stops.
@@ -161,7 +161,7 @@ Module CalibrationLoader
                 ' reset is read after Check_Parola_Tabelle; when set, the password change is
                 ' announced for this category and table.
                 If reset Then
-                    GallaNor.ProcessAndWindowModule.CalibrationPasswordHasChanged(CalibrationInfoType.DescriptorCategory, selected_table, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName)
+                    CalneZa.ProcessAndWindowModule.CalibrationPasswordHasChanged(CalibrationInfoType.DescriptorCategory, selected_table, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName)
                 End If
             Else
                 CalibrationInfoType.Parola_Ok = False

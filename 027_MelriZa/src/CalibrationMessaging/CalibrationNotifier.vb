@@ -16,18 +16,18 @@ Module CalibrationNotifier
         Dim hWnd As IntPtr
         ' Any failure is ignored. A failed lookup leaves hWnd at zero, so nothing is sent.
         On Error Resume Next
-        hWnd = GallaNor.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_MAINMENU_MSG_MANAGER")
+        hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_MAINMENU_MSG_MANAGER")
         If hWnd <> 0 Then
-            GallaNor.MessageModule.SuperSendMessage(hWnd, GallaNor.CommonModuleAC.WM_ECTDN_NOTIFY, 3, b)
+            CalneZa.MessageModule.SuperSendMessage(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_NOTIFY, 3, b)
         End If
     End Sub
     Public Sub NotifyMainMenuWindowState(b As Integer)
         ' Lookup and send errors are swallowed without any report.
         Try
             Dim hWnd As IntPtr
-            hWnd = GallaNor.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_MAINMENU_MSG_MANAGER")
+            hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_MAINMENU_MSG_MANAGER")
             If hWnd.ToInt32 <> 0 Then
-                GallaNor.MessageModule.SuperSendMessage(hWnd, GallaNor.CommonModuleAC.WM_ECTDN_NOTIFY_WINDOWSTATE, 3, b)
+                CalneZa.MessageModule.SuperSendMessage(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_NOTIFY_WINDOWSTATE, 3, b)
             End If
         Catch ex As Exception
 
@@ -42,29 +42,29 @@ Module CalibrationNotifier
         Dim hWnd As IntPtr
         Select Case b
             Case 2
-                hWnd = GallaNor.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_CALIBRATION_MSG_MANAGER")
+                hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_CALIBRATION_MSG_MANAGER")
                 If hWnd <> 0 Then
-                    PostMessageA(hWnd, GallaNor.CommonModuleAC.WM_ECTDN_LANGUAGE, W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel, 0)
+                    PostMessageA(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_LANGUAGE, W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel, 0)
                 End If
             Case 3
-                hWnd = GallaNor.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_DISPLAY_MSG_MANAGER")
+                hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_DISPLAY_MSG_MANAGER")
                 If hWnd <> 0 Then
-                    PostMessageA(hWnd, GallaNor.CommonModuleAC.WM_ECTDN_LANGUAGE, W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel, 0)
+                    PostMessageA(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_LANGUAGE, W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel, 0)
                 End If
             Case 4
-                hWnd = GallaNor.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_DEVICEEDITOR_MSG_MANAGER")
+                hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_DEVICEEDITOR_MSG_MANAGER")
                 If hWnd <> 0 Then
-                    PostMessageA(hWnd, GallaNor.CommonModuleAC.WM_ECTDN_LANGUAGE, W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel, 0)
+                    PostMessageA(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_LANGUAGE, W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel, 0)
                 End If
             Case 5
-                hWnd = GallaNor.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_PROGRAMMER_MSG_MANAGER")
+                hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_PROGRAMMER_MSG_MANAGER")
                 If hWnd <> 0 Then
-                    PostMessageA(hWnd, GallaNor.CommonModuleAC.WM_ECTDN_LANGUAGE, W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel, 0)
+                    PostMessageA(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_LANGUAGE, W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel, 0)
                 End If
         End Select
     End Sub
 
-    Public Sub RefreshChangedCalibrationControls(ByVal b As GallaNor.EvneZa.PassaggioDatiEditazioneCalibrazione)
+    Public Sub RefreshChangedCalibrationControls(ByVal b As CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione)
 
         Dim deviceName As String = ""
         Dim descriptor As String = ""
@@ -126,7 +126,7 @@ Module CalibrationNotifier
                                                         ' start plus the row's OffsetByte, which may be
                                                         ' written in hex or decimal. The sum is narrowed to
                                                         ' 32 bits.
-                                                        Dim OffsetIniziale As UInt32 = CType(FormDisplayModeIniz + CType(GallaNor.StringModule.ValTollerante_EsaDecSeparatori(OffsetString, trovatoDummy), UInt32), UInt32)
+                                                        Dim OffsetIniziale As UInt32 = CType(FormDisplayModeIniz + CType(CalneZa.StringModule.ValTollerante_EsaDecSeparatori(OffsetString, trovatoDummy), UInt32), UInt32)
                                                         Dim IIniz As UInt32 = CType(OffsetIniziale, Long)
                                                         ' Inclusive last byte: IIniz + NByte - 1.
                                                         Dim IFin As UInt32 = CType(IIniz + CType(LeggiDatiArrayElementValuesDataRow.Item("NByte"), Integer) - CType(1, Long), UInt32)
@@ -145,8 +145,8 @@ Module CalibrationNotifier
                                                                 ' before it is reread. If it is still at minimum
                                                                 ' afterwards, the control's read time is set to the
                                                                 ' current tick count.
-                                                                If Tabella_Array.Stability = GallaNor.ECTConst.ArrayStabilitylevels.minima Then
-                                                                    Tabella_Array.Stability = GallaNor.ECTConst.ArrayStabilitylevels.media
+                                                                If Tabella_Array.Stability = CalneZa.ECTConst.ArrayStabilitylevels.minima Then
+                                                                    Tabella_Array.Stability = CalneZa.ECTConst.ArrayStabilitylevels.media
                                                                 End If
                                                                 Dim RicalcoliArrayDouble As Boolean = False
                                                                 ' Forces a first-run refresh that keeps the current
@@ -156,7 +156,7 @@ Module CalibrationNotifier
                                                                 Dim CommandString As String
                                                                 CommandString = App.DeviceStatus.CalibrationTools.GetWindowTitle(c)
                                                                 Tabella_Array.refreshdacentralina(CommandString, RicalcoliArrayDouble)
-                                                                If Tabella_Array.Stability = GallaNor.ECTConst.ArrayStabilitylevels.minima Then
+                                                                If Tabella_Array.Stability = CalneZa.ECTConst.ArrayStabilitylevels.minima Then
                                                                     c.LatestReadTime = Environment.TickCount
                                                                 End If
                                                             End If
@@ -236,9 +236,9 @@ Module CalibrationNotifier
         Dim hWnd As IntPtr
         ' As in NotifyMainMenu, errors are ignored and a failed lookup sends nothing.
         On Error Resume Next
-        hWnd = GallaNor.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_DEVICEEDITOR_MSG_MANAGER")
+        hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_DEVICEEDITOR_MSG_MANAGER")
         If hWnd <> 0 Then
-            GallaNor.MessageModule.SuperSendMessage(hWnd, GallaNor.CommonModuleAC.WM_ECTDN_RELOAD_DEVICE, 3, b)
+            CalneZa.MessageModule.SuperSendMessage(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_RELOAD_DEVICE, 3, b)
         End If
     End Sub
 
@@ -246,7 +246,7 @@ Module CalibrationNotifier
     ''' Sends the edit structure followed by one record per modified byte: the bytes of its offset,
     ''' then the value before and the value after.
     ''' </summary>
-    Public Sub SendCalibrationDataToMainMenu(DatiTx As GallaNor.EvneZa.PassaggioDatiEditazioneCalibrazione, ByVal wParam As Integer, Optional modifiedBytes As GallaNor.EvneZa.ModifiedByteInfo() = Nothing)
+    Public Sub SendCalibrationDataToMainMenu(DatiTx As CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione, ByVal wParam As Integer, Optional modifiedBytes As CalneZa.EvneZa.ModifiedByteInfo() = Nothing)
         Dim MyDati_as_text As String, infoText As String
         infoText = CType(wParam, String)
         infoText = infoText + "; "
@@ -257,15 +257,15 @@ Module CalibrationNotifier
         infoText = infoText + New String(DatiTx.Descriptor).Trim
         MyDati_as_text = infoText
         Dim hWnd As IntPtr
-        hWnd = GallaNor.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_MAINMENU_MSG_MANAGER")
+        hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_MAINMENU_MSG_MANAGER")
         If hWnd.ToInt32 <> 0 Then
             ' ToByteArray replaces this array. Its length must not exceed StructureSize, because
             ' allBytes reserves only StructureSize bytes ahead of the extra records, which are
             ' copied directly after it.
             Dim dataAsText(DatiTx.StructureSize) As Byte
             dataAsText = DatiTx.ToByteArray
-            Dim copyData As GallaNor.MessageModule.COPYDATASTRUCT
-            copyData = New GallaNor.MessageModule.COPYDATASTRUCT
+            Dim copyData As CalneZa.MessageModule.COPYDATASTRUCT
+            copyData = New CalneZa.MessageModule.COPYDATASTRUCT
             Dim extraBytes() As Byte = New Byte() {}
             Dim extraSize As Int32 = 0
             If modifiedBytes IsNot Nothing Then
@@ -306,18 +306,18 @@ Module CalibrationNotifier
             copyData.cbData = DatiTx.StructureSize + extraSize
             copyData.dwData = IntPtr.Zero
             copyData.lpData = dataPointer
-            GallaNor.MessageModule.SuperSendMessageCopy(hWnd, 74, wParam + 3, copyData)
+            CalneZa.MessageModule.SuperSendMessageCopy(hWnd, 74, wParam + 3, copyData)
         End If
     End Sub
     'Fine x modifica manuale stringa calibrazione
     'Inizio per cambio stato edit
-    Public Sub SyncCalibrationTickAndIndex(ByVal b As GallaNor.EvneZa.PassaggioDatiEditazioneCalibrazione)
+    Public Sub SyncCalibrationTickAndIndex(ByVal b As CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione)
         Dim index As Short
         For index = 0 To CType(UBound(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates), Short)
             If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).Loaded Then
                 Select Case W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).Sottomodalita_comunicazione
                     Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE
-                        Dim isSame As Boolean = GallaNor.EvneZa.UguaglianzaDatiEditazioneCalibrazione(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).CalibrazionePassaggio, b)
+                        Dim isSame As Boolean = CalneZa.EvneZa.UguaglianzaDatiEditazioneCalibrazione(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).CalibrazionePassaggio, b)
                         If isSame Then
                             W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).CalibrazionePassaggio.StartTick = b.StartTick
                             W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).CalibrazionePassaggio.Index = b.Index
@@ -329,7 +329,7 @@ Module CalibrationNotifier
                                 controlType = c.tipo
                                 Select Case controlType
                                     Case 6
-                                        Dim isSame As Boolean = GallaNor.EvneZa.UguaglianzaDatiEditazioneCalibrazione(c.CalibrazionePassaggio, b)
+                                        Dim isSame As Boolean = CalneZa.EvneZa.UguaglianzaDatiEditazioneCalibrazione(c.CalibrazionePassaggio, b)
                                         If isSame Then
                                             c.CalibrazionePassaggio.StartTick = b.StartTick
                                             c.CalibrazionePassaggio.Index = b.Index
@@ -348,12 +348,12 @@ Module CalibrationNotifier
         ' three notifiers below.
         Dim notifyValue As Integer
         Try
-            hWnd = GallaNor.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_CALIBRATION_MSG_MANAGER")
+            hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_CALIBRATION_MSG_MANAGER")
             If hWnd.ToInt32 <> 0 Then
-                GallaNor.MessageModule.SuperSendMessage(hWnd, GallaNor.CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONGRAPHICPARAMETERCHANGED, 3, notifyValue)
+                CalneZa.MessageModule.SuperSendMessage(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONGRAPHICPARAMETERCHANGED, 3, notifyValue)
             End If
         Catch ex As Exception
-            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
         End Try
     End Sub
 
@@ -361,12 +361,12 @@ Module CalibrationNotifier
         Dim hWnd As IntPtr
         Dim notifyValue As Integer
         Try
-            hWnd = GallaNor.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_CALIBRATION_MSG_MANAGER")
+            hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_CALIBRATION_MSG_MANAGER")
             If hWnd.ToInt32 <> 0 Then
-                GallaNor.MessageModule.SuperSendMessage(hWnd, GallaNor.CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONBPVISIBILITYCHANGED, 3, notifyValue)
+                CalneZa.MessageModule.SuperSendMessage(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONBPVISIBILITYCHANGED, 3, notifyValue)
             End If
         Catch ex As Exception
-            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
         End Try
     End Sub
 
@@ -374,12 +374,12 @@ Module CalibrationNotifier
         Dim hWnd As IntPtr
         Dim notifyValue As Integer
         Try
-            hWnd = GallaNor.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_CALIBRATION_MSG_MANAGER")
+            hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_CALIBRATION_MSG_MANAGER")
             If hWnd.ToInt32 <> 0 Then
-                GallaNor.MessageModule.SuperSendMessage(hWnd, GallaNor.CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONDYNAMICEDITPOINTCHANGED, 3, notifyValue)
+                CalneZa.MessageModule.SuperSendMessage(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONDYNAMICEDITPOINTCHANGED, 3, notifyValue)
             End If
         Catch ex As Exception
-            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
         End Try
     End Sub
 
@@ -387,12 +387,12 @@ Module CalibrationNotifier
         Dim hWnd As IntPtr
         Dim notifyValue As Integer
         Try
-            hWnd = GallaNor.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_CALIBRATION_MSG_MANAGER")
+            hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_CALIBRATION_MSG_MANAGER")
             If hWnd.ToInt32 <> 0 Then
-                GallaNor.MessageModule.SuperSendMessage(hWnd, GallaNor.CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONCONFIRMATIONSCHANGED, 3, notifyValue)
+                CalneZa.MessageModule.SuperSendMessage(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONCONFIRMATIONSCHANGED, 3, notifyValue)
             End If
         Catch ex As Exception
-            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
         End Try
     End Sub
 

@@ -1,5 +1,6 @@
 Imports TalvaLor
 Imports GallaNor
+Imports CalneZa
 Imports MelriZa
 Imports W7kHE9rWcbWLx9JQ3mTM
 Imports AppContext
@@ -410,7 +411,7 @@ Partial Friend Class DisplayManager
 
         ' The width is measured on the cleaned string, so it can differ from the raw text on
         ' screen.
-        TestoCandidato = GallaNor.StringModule.PULISCI_STRINGA(TestoCandidato, False)
+        TestoCandidato = CalneZa.StringModule.PULISCI_STRINGA(TestoCandidato, False)
 
         MeasureText(ctrl.Fonte, TestoCandidato, larghezza, altezza)
 
@@ -419,7 +420,7 @@ Partial Friend Class DisplayManager
     Private Sub ResizeTitleLabel(ByVal ctrl As CtrlWinClass, ByRef etichetta As DevComponents.DotNetBar.LabelX)
         Dim testo As String = etichetta.Text
 
-        testo = GallaNor.StringModule.PULISCI_STRINGA(testo, False)
+        testo = CalneZa.StringModule.PULISCI_STRINGA(testo, False)
 
         Dim circa, exact As Integer
         MeasureText(ctrl.Fonte, testo, circa, exact)
@@ -435,7 +436,7 @@ Partial Friend Class DisplayManager
     Private Sub ResizeLabel(ByVal ctrl As CtrlWinClass, ByRef etichetta As System.Windows.Forms.Label)
         Dim testo As String = etichetta.Text
 
-        testo = GallaNor.StringModule.PULISCI_STRINGA(testo, False)
+        testo = CalneZa.StringModule.PULISCI_STRINGA(testo, False)
         Dim circa, exact As Integer
         MeasureText(ctrl.Fonte, testo, circa, exact)
         If circa > etichetta.Width Then
@@ -448,7 +449,7 @@ Partial Friend Class DisplayManager
     Private Sub ResizeTextBox(ByVal ctrl As CtrlWinClass, ByRef casella As System.Windows.Forms.TextBox)
         Dim testo As String = casella.Text
 
-        testo = GallaNor.StringModule.PULISCI_STRINGA(testo, False)
+        testo = CalneZa.StringModule.PULISCI_STRINGA(testo, False)
         Dim circa, exact As Integer
         MeasureText(ctrl.Fonte, testo, circa, exact)
         ' Unlike the labels, text boxes only grow in height as well as width.
@@ -463,7 +464,7 @@ Partial Friend Class DisplayManager
     Private Sub ResizeTextBoxX(ByVal ctrl As CtrlWinClass, ByRef casella As DevComponents.DotNetBar.Controls.TextBoxX)
         Dim testo As String = casella.Text
 
-        testo = GallaNor.StringModule.PULISCI_STRINGA(testo, False)
+        testo = CalneZa.StringModule.PULISCI_STRINGA(testo, False)
         Dim circa, exact As Integer
         MeasureText(ctrl.Fonte, testo, circa, exact)
         If circa > casella.Width Then
@@ -478,7 +479,7 @@ Partial Friend Class DisplayManager
         ' metto spazi per ottenere margine a destra...
         Dim testo As String = misura.MyValueText() + " "
 
-        testo = GallaNor.StringModule.PULISCI_STRINGA(testo, False)
+        testo = CalneZa.StringModule.PULISCI_STRINGA(testo, False)
 
 
         Dim circa, exact As Integer
@@ -498,7 +499,7 @@ Partial Friend Class DisplayManager
         ' metto spazi per ottenere margine a destra...
         Dim testo As String = potenziometro.MyValueText() + " "
 
-        testo = GallaNor.StringModule.PULISCI_STRINGA(testo, False)
+        testo = CalneZa.StringModule.PULISCI_STRINGA(testo, False)
 
         Dim circa, exact As Integer
         MeasureText(ctrl.Fonte, testo, circa, exact)

@@ -57,7 +57,7 @@ Namespace DeviceVersionLoader
                     Else
                         ' Also shown when ReadStaticTableAddress found no device name or source
                         ' device, since both cases set enableError.
-                        AppContext.AppContext.Connections(0).BRISATIXCommObj.MessaggioProblemaComunicazione(App.DeviceStatus.CalibrationTools.CalibrationDescriptor, AppContext.AppContext.MenuDatabase, CInt(W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel), GallaNor.EvneZa.VoceDiDatabaseMenu(AppContext.AppContext.MenuDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_Learn", W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName, Nothing), False)
+                        AppContext.AppContext.Connections(0).BRISATIXCommObj.MessaggioProblemaComunicazione(App.DeviceStatus.CalibrationTools.CalibrationDescriptor, AppContext.AppContext.MenuDatabase, CInt(W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel), CalneZa.EvneZa.VoceDiDatabaseMenu(AppContext.AppContext.MenuDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_Learn", W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName, Nothing), False)
                     End If
                 End If
             End If
@@ -130,7 +130,7 @@ Namespace DeviceVersionLoader
                     End If
                 End If
                 Dim readOk As Boolean
-                Dim savedStaticTableAddress As New GallaNor.AddressS
+                Dim savedStaticTableAddress As New CalneZa.AddressS
                 ' Captured before any address is resolved and written back just before the status
                 ' read, so that read sees the start address held on entry.
                 savedStaticTableAddress = AppContext.AppContext.Connections(0).BRISATIXCommObj.DevIDVAR(App.DeviceStatus.CalibrationTools.CalibrationDescriptor).StaticTableStartAddress

@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports TalvaLor
 Imports System.IO
-Imports GallaNor
+Imports CalneZa
 Imports DorroLio
 Imports MelriZa
 Imports W7kHE9rWcbWLx9JQ3mTM
@@ -38,7 +38,7 @@ Module WorkspaceModule
     ''' </summary>
     Public Function GetImportFilePath() As String
         Dim sWorkspaceDirectory As String
-        sWorkspaceDirectory = GallaNor.EvneZa.GetWorkspaceDirectory("")
+        sWorkspaceDirectory = CalneZa.EvneZa.GetWorkspaceDirectory("")
         If Not Directory.Exists(sWorkspaceDirectory) Then
             GetImportFilePath = "" : Exit Function
         End If
@@ -51,7 +51,7 @@ Module WorkspaceModule
     ''' </summary>
     Public Function GetExportFilePath() As String
         Dim sWorkspaceDirectory As String
-        sWorkspaceDirectory = GallaNor.EvneZa.GetWorkspaceDirectory("")
+        sWorkspaceDirectory = CalneZa.EvneZa.GetWorkspaceDirectory("")
         If Not Directory.Exists(sWorkspaceDirectory) Then
             GetExportFilePath = "" : Exit Function
         End If
@@ -68,7 +68,7 @@ Module WorkspaceModule
             If File.Exists(sNomeFile) Then
                 Dim sTempString As String
                 sTempString = System.IO.File.ReadAllText(sNomeFile)
-                GallaNor.BriraLix.SetFreezeRayWorkspace(sTempString)
+                CalneZa.BriraLix.SetFreezeRayWorkspace(sTempString)
             End If
             AppContext.AppContext.LastActionTicks = Environment.TickCount
         End If
@@ -101,7 +101,7 @@ Module WorkspaceModule
         If sNomeFile = "" Then
             Exit Sub
         End If
-        Dim sFileUSR As String = GallaNor.EvneZa.FenmeVia("") & "\USER\" & ClientUtilityModule.LastDeviceName & ".USR"
+        Dim sFileUSR As String = CalneZa.EvneZa.FenmeVia("") & "\USER\" & ClientUtilityModule.LastDeviceName & ".USR"
         If (Right$(sFileUSR, 1) = "\") Then
             sFileUSR = Left$(sFileUSR, Len(sFileUSR) - 1)
         End If
@@ -295,12 +295,12 @@ Module WorkspaceModule
             BuildExportWorkspace = ""
             Exit Function
         End If
-        Dim sWorkspaceDirectory As String = GallaNor.EvneZa.GetWorkspaceDirectory("")
+        Dim sWorkspaceDirectory As String = CalneZa.EvneZa.GetWorkspaceDirectory("")
         If Not Directory.Exists(sWorkspaceDirectory) Then
             BuildExportWorkspace = ""
             Exit Function
         End If
-        Dim sFileUSR As String = GallaNor.EvneZa.FenmeVia("") & "\USER\" & ClientUtilityModule.LastDeviceName & ".USR"
+        Dim sFileUSR As String = CalneZa.EvneZa.FenmeVia("") & "\USER\" & ClientUtilityModule.LastDeviceName & ".USR"
         If (Right$(sFileUSR, 1) = "\") Then
             sFileUSR = Left$(sFileUSR, Len(sFileUSR) - 1)
         End If
@@ -643,7 +643,7 @@ Module WorkspaceModule
                 End If
                 MainWindowModule.DisableControl_OnLoadDisplayWorkspace()
 
-                Dim sFileUSR As String = GallaNor.EvneZa.FenmeVia("") & "\USER\" & ClientUtilityModule.LastDeviceName & ".USR"
+                Dim sFileUSR As String = CalneZa.EvneZa.FenmeVia("") & "\USER\" & ClientUtilityModule.LastDeviceName & ".USR"
                 If (Right$(sFileUSR, 1) = "\") Then
                     sFileUSR = Left$(sFileUSR, Len(sFileUSR) - 1)
                 End If
@@ -682,7 +682,7 @@ Module WorkspaceModule
                                 ' is empty), then name.WIN\name.WDB. With the save example this
                                 ' gives "C:\D\USER\X.USR\Plant\Line1\Tank.WIN\Tank.WDB".
                                 Dim sTempDisplayPath As String = sFileUSR & RelativePath & "\" & sTempName & ".WIN\" & sTempName & ".WDB"
-                                sTempDisplayPath = GallaNor.EvneZa.GetLastVersionDb(sTempDisplayPath)
+                                sTempDisplayPath = CalneZa.EvneZa.GetLastVersionDb(sTempDisplayPath)
                                 If File.Exists(sTempDisplayPath) Then
 
                                     Dim sDisplayContentType As DisplayFormStateClass.CONTAINER_TYPE
@@ -751,7 +751,7 @@ Module WorkspaceModule
                                 ' Calibration windows are stored as name.CWD\name.CDB under the
                                 ' same user folder and relative path.
                                 Dim sTempDisplayPath As String = sFileUSR & RelativePath & "\" & sTempName & ".CWD\" & sTempName & ".CDB"
-                                sTempDisplayPath = GallaNor.EvneZa.GetLastVersionDb(sTempDisplayPath)
+                                sTempDisplayPath = CalneZa.EvneZa.GetLastVersionDb(sTempDisplayPath)
                                 If File.Exists(sTempDisplayPath) Then
                                     Dim sDisplayContentType As DisplayFormStateClass.CONTAINER_TYPE
                                     sDisplayContentType = DisplayFormStateClass.CONTAINER_TYPE.CALIBRATIONITEMS
@@ -890,7 +890,7 @@ Module WorkspaceModule
     Private Sub ImportWorkspaceCore()
         Dim SuccessfulRead As Boolean
         Dim dataCRCIsWrong As Boolean
-        Dim sWorkspaceDirectory As String = GallaNor.EvneZa.GetWorkspaceDirectory("")
+        Dim sWorkspaceDirectory As String = CalneZa.EvneZa.GetWorkspaceDirectory("")
         If Not Directory.Exists(sWorkspaceDirectory) Then
             Exit Sub
         End If
@@ -1010,7 +1010,7 @@ Module WorkspaceModule
                 MainWindowModule.MainTabStrip.RecalcLayout()
                 MainWindowModule.MainTabStrip.Refresh()
 
-                Dim sFileUSR As String = GallaNor.EvneZa.FenmeVia("") & "\USER\" & ClientUtilityModule.LastDeviceName & ".USR"
+                Dim sFileUSR As String = CalneZa.EvneZa.FenmeVia("") & "\USER\" & ClientUtilityModule.LastDeviceName & ".USR"
                 If (Right$(sFileUSR, 1) = "\") Then
                     sFileUSR = Left$(sFileUSR, Len(sFileUSR) - 1)
                 End If
@@ -1062,7 +1062,7 @@ Module WorkspaceModule
                                 End If
                                 Dim InThisPage As Boolean = True
                                 Dim sTempDisplayPath As String = sFileUSR & RelativePath & "\" & sTempName & ".WIN\" & sTempName & ".WDB"
-                                sTempDisplayPath = GallaNor.EvneZa.GetLastVersionDb(sTempDisplayPath)
+                                sTempDisplayPath = CalneZa.EvneZa.GetLastVersionDb(sTempDisplayPath)
                                 If File.Exists(sTempDisplayPath) Then
 
                                     Dim sDisplayContentType As DisplayFormStateClass.CONTAINER_TYPE
@@ -1133,7 +1133,7 @@ Module WorkspaceModule
                                 Dim InThisPage As Boolean = False
                                 Dim sTempDisplayPath As String = sFileUSR & RelativePath & "\" & sTempName & ".WIN\" & sTempName & ".WDB"
 
-                                sTempDisplayPath = GallaNor.EvneZa.GetLastVersionDb(sTempDisplayPath)
+                                sTempDisplayPath = CalneZa.EvneZa.GetLastVersionDb(sTempDisplayPath)
                                 If File.Exists(sTempDisplayPath) Then
 
                                     Dim sDisplayContentType As DisplayFormStateClass.CONTAINER_TYPE
@@ -1207,7 +1207,7 @@ Module WorkspaceModule
                                 ' outside any page, like a floating window.
                                 Dim InThisPage As Boolean = MainWindowModule.MainTabStrip.Tabs(PageIndex).Name <> MainWindowModule.GetHiddenTabName()
                                 Dim sTempDisplayPath As String = sFileUSR & RelativePath & "\" & sTempName & ".CWD\" & sTempName & ".CDB"
-                                sTempDisplayPath = GallaNor.EvneZa.GetLastVersionDb(sTempDisplayPath)
+                                sTempDisplayPath = CalneZa.EvneZa.GetLastVersionDb(sTempDisplayPath)
                                 If File.Exists(sTempDisplayPath) Then
                                     Dim sDisplayContentType As DisplayFormStateClass.CONTAINER_TYPE
                                     sDisplayContentType = DisplayFormStateClass.CONTAINER_TYPE.CALIBRATIONITEMS
@@ -1328,7 +1328,7 @@ Module WorkspaceModule
     ''' </summary>
     Public Sub DeleteWorkspaceFiles()
         IsExportPending = False 'Disattiva Export automatici!
-        Dim sWorkspaceDirectory As String = GallaNor.EvneZa.GetWorkspaceDirectory("")
+        Dim sWorkspaceDirectory As String = CalneZa.EvneZa.GetWorkspaceDirectory("")
         If Not Directory.Exists(sWorkspaceDirectory) Then
             Exit Sub
         End If
@@ -1349,8 +1349,8 @@ Module WorkspaceModule
     ''' .USR path.
     ''' </summary>
     Public Function GetUserWorkspaceFile(ByRef sNomeFileTemp As String) As String
-        Dim sFileUSR As String = GallaNor.EvneZa.FenmeVia("") & "\USER\" & ClientUtilityModule.LastDeviceName & ".USR"
-        sNomeFileTemp = GallaNor.EvneZa.GetWorkspaceDirectory(sFileUSR)
+        Dim sFileUSR As String = CalneZa.EvneZa.FenmeVia("") & "\USER\" & ClientUtilityModule.LastDeviceName & ".USR"
+        sNomeFileTemp = CalneZa.EvneZa.GetWorkspaceDirectory(sFileUSR)
         If Not Directory.Exists(sNomeFileTemp) Then
             Try
                 Directory.CreateDirectory(sNomeFileTemp)

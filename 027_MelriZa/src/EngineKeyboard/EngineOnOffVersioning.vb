@@ -81,7 +81,7 @@ Module EngineOnOffVersioning
 
         myStat.DbMisBasePuro_set(CalibrationTools.CalibrationSourceName)
 
-        Dim AddressRegister As New GallaNor.AddressS
+        Dim AddressRegister As New CalneZa.AddressS
         ' The static table start address is saved here and written back after the status address
         ' is resolved. It therefore ends up as it was, whatever the resolving call does to it.
         AddressRegister = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CalibrationTools.CalibrationSourceName).StaticTableStartAddress
@@ -208,7 +208,7 @@ Module EngineOnOffVersioning
                                         ScratchPadB = 19
                                         Call AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible).ReadOnlyAddressValue(), ScratchPadB, myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(mDbMisBasePuro).LSBMSB)
                                         ' The reply is read 100 ms after the write.
-                                        GallaNor.TimeModule.msPause(100)
+                                        CalneZa.TimeModule.msPause(100)
                                         tmrScaduto = False
                                         Dim xData(-1) As Byte
                                         ' The reply value overwrites Attiva. Select Case evaluated
@@ -232,7 +232,7 @@ Module EngineOnOffVersioning
 
                                         ScratchPadB = 18
                                         Call AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible).ReadOnlyAddressValue(), ScratchPadB, myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(mDbMisBasePuro).LSBMSB)
-                                        GallaNor.TimeModule.msPause(100)
+                                        CalneZa.TimeModule.msPause(100)
                                         Dim xData(-1) As Byte
                                         OnOffState = AppContext.AppContext.Devices(0).ECTCommObj.SCO_ReadDataCAN(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible, mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible).ReadOnlyAddressValue(), myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible), LenNVNrx, Attiva, xData)
 
@@ -258,7 +258,7 @@ Module EngineOnOffVersioning
                 Else
 
                     ' mDbMisBasePuro is still empty on this path.
-                    AppContext.AppContext.Devices(0).ECTCommObj.MessaggioProblemaComunicazione(mDbMisBasePuro, AppContext.AppContext.ErrorsToDisplay, W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.ThresholdLevel, GallaNor.EvneZa.VoceDiDatabaseMenu(AppContext.AppContext.ErrorsToDisplay, "CommunicationErrorMessages", "DETAILED_ERROR_EngineOnOff", W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.OperatorName, Nothing), False)
+                    AppContext.AppContext.Devices(0).ECTCommObj.MessaggioProblemaComunicazione(mDbMisBasePuro, AppContext.AppContext.ErrorsToDisplay, W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.ThresholdLevel, CalneZa.EvneZa.VoceDiDatabaseMenu(AppContext.AppContext.ErrorsToDisplay, "CommunicationErrorMessages", "DETAILED_ERROR_EngineOnOff", W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.OperatorName, Nothing), False)
 
                 End If
 

@@ -2,9 +2,9 @@ Imports System.IO
 Imports System.Drawing.Printing
 Imports DevComponents.DotNetBar.Controls
 Imports System.ComponentModel
-Imports GallaNor
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.FormAndControlModule
+Imports CalneZa
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.FormAndControlModule
 Imports TalvaLor
 Imports MelriZa
 Imports ApplicationRuntime

@@ -1,5 +1,5 @@
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
 Imports DevComponents.DotNetBar
 Imports Nevron.Chart
 Imports Nevron.GraphicsCore

@@ -1,6 +1,7 @@
 Imports TalvaLor
 Imports DorroLio
-Imports GallaNor
+Imports CalneZa
+Imports EvneZa = CalneZa.EvneZa
 Imports ECTSCLibrary
 Imports ECTSCLibrary2
 Imports System.ComponentModel
@@ -15,7 +16,7 @@ Namespace MelriZa
 Partial Public Class Controllo_tipo_CalibrationArray
     Inherits System.Windows.Forms.UserControl
 
-    Private mObjectDescriptor As GallaNor.OggettoDescrittoreClass
+    Private mObjectDescriptor As CalneZa.OggettoDescrittoreClass
     Private mArrayContent As TalvaLor.ContenutoArray
 
     ''' <summary>
@@ -150,7 +151,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         Dim YnoEnter As String = ""
         Dim codice1 As String = ""
         Dim testomemo As String = ""
-        Dim campi_ecplus As New List(Of GallaNor.EvneZa.GridBPsIndexes)
+        Dim campi_ecplus As New List(Of CalneZa.EvneZa.GridBPsIndexes)
 
         Dim before_bp1_min As Double
         Dim before_bp1_max As Double
@@ -198,7 +199,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             ' service.
             Dim debug_matrix As Byte() = {}
             CreaTabella0Based(debug_matrix, AppState.FormStates(_currentIndex).Base.num_bytes_tabella)
-            Dim local_modified_bytes As GallaNor.EvneZa.ModifiedByteInfo()
+            Dim local_modified_bytes As CalneZa.EvneZa.ModifiedByteInfo()
             local_modified_bytes = {}
 
             ' The edit works on a copy of _dataModified. The copy is written back only when the
@@ -298,7 +299,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             ' Get it back
             Dim s As String = Clipboard.GetText(TextDataFormat.Text)
 
-            GallaNor.StringModule.SostituisciStringa(s, ".", GallaNor.StringModule.SeparatoreDecimali)
+            CalneZa.StringModule.SostituisciStringa(s, ".", CalneZa.StringModule.SeparatoreDecimali)
             ' SetText replaces the whole clipboard content, so the other formats from
             ' GetClipboardContent are dropped and only the converted text stays. Every point in
             ' the text is replaced, not only decimal points.
@@ -365,8 +366,8 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
             ' Both a comma and the local decimal separator become a point, so a comma used as
             ' thousands grouping also becomes a decimal point, e.g. 1,234 turns into 1.234.
-            GallaNor.StringModule.SostituisciStringa(ClipboardText, ",", ".")  ' controllo e inverto il separatore dei decimali virgola-punto
-            GallaNor.StringModule.SostituisciStringa(ClipboardText, GallaNor.StringModule.SeparatoreDecimali, ".")  ' controllo e inverto il separatore dei decimali virgola-punto
+            CalneZa.StringModule.SostituisciStringa(ClipboardText, ",", ".")  ' controllo e inverto il separatore dei decimali virgola-punto
+            CalneZa.StringModule.SostituisciStringa(ClipboardText, CalneZa.StringModule.SeparatoreDecimali, ".")  ' controllo e inverto il separatore dei decimali virgola-punto
             ' Rows are split on CR alone, so with CRLF text every piece after the first starts
             ' with the LF.
             ClipboardRows = ClipboardText.Split(Chr(13))
@@ -385,11 +386,11 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                         For ColonnaCorrente = 0 To NumberOfColumns
                             ' Empty elements leave the cell's current value.
-                            If GallaNor.StringModule.PULISCI_STRINGA(Elements(ColonnaCorrente), False) <> "" Then
+                            If CalneZa.StringModule.PULISCI_STRINGA(Elements(ColonnaCorrente), False) <> "" Then
                                 Try
                                     ' controllo che la cella che aggiungo ID nelle sue coordinate
                                     If LocalGrid.SelectedCells.Contains(LocalGrid(Colonna_Fine + ColonnaCorrente, Riga_Fine)) Then
-                                        LocalGrid(Colonna_Fine + ColonnaCorrente, Riga_Fine).Value = Convert.ChangeType(GallaNor.StringModule.PULISCI_STRINGA(Elements(ColonnaCorrente), False), LocalGrid(Colonna_Fine + ColonnaCorrente, Riga_Fine).ValueType)
+                                        LocalGrid(Colonna_Fine + ColonnaCorrente, Riga_Fine).Value = Convert.ChangeType(CalneZa.StringModule.PULISCI_STRINGA(Elements(ColonnaCorrente), False), LocalGrid(Colonna_Fine + ColonnaCorrente, Riga_Fine).ValueType)
                                     Else
                                         ' non esce mai dall'incolla non aggiorno piu'
                                         Exit For

@@ -5,7 +5,7 @@ Imports DevComponents.DotNetBar.Controls
 Imports Nevron.Chart.WinForm
 Imports Nevron.Chart
 Imports System.Math
-Imports GallaNor
+Imports CalneZa
 Imports BelneVex
 Imports DorroLio
 Imports W7kHE9rWcbWLx9JQ3mTM.GlobalVar
@@ -118,7 +118,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 Try
                     Grid_New.CurrentCell = Grid_New.Rows(FormStates(_currentIndex).Lastr_trovato - 1).Cells(FormStates(_currentIndex).Lastc_trovato - 1)
                 Catch ex As Exception
-                    GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                    CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                 End Try
             End If
         End If
@@ -280,7 +280,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             Dim LocalIsValid As Boolean = False
             finestra = CalibrationTools.FindControlByKey(LoopKEy, LocalIsValid)
         Catch ex As Exception
-            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
             Exit Sub
         End Try
         Dim Ntestimale As Double

@@ -2,9 +2,10 @@
 
 Imports TalvaLor.EvneZa
 Imports GallaNor
-Imports GallaNor.CommonModuleAC
+Imports CalneZa
+Imports CalneZa.CommonModuleAC
 Imports GallaNor.ECTReportClassModule
-Imports GallaNor.EvneZa
+Imports CalneZa.EvneZa
 
 #End Region
 

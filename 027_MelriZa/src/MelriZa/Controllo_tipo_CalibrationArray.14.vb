@@ -1,5 +1,6 @@
 Imports TALVALOR
 Imports GallaNor
+Imports CalneZa
 Imports System.Threading
 Imports W7kHE9rWcbWLx9JQ3mTM
 
@@ -61,40 +62,40 @@ Partial Public Class Controllo_tipo_CalibrationArray
         ' tipondim and the counts unchanged.
         Select Case output.tipo
 
-            Case GallaNor.ClassCalibrationSubType.SingleBPFixedArray, _
-            GallaNor.ClassCalibrationSubType.SingleBPFixedArrayMSB_LSB, _
-            GallaNor.ClassCalibrationSubType.SingleBPVariableArray, _
-            GallaNor.ClassCalibrationSubType.SingleBPVariableArrayMSB_LSB, _
-            GallaNor.ClassCalibrationSubType.SingleBPFixedArrayByteValued
+            Case CalneZa.ClassCalibrationSubType.SingleBPFixedArray, _
+            CalneZa.ClassCalibrationSubType.SingleBPFixedArrayMSB_LSB, _
+            CalneZa.ClassCalibrationSubType.SingleBPVariableArray, _
+            CalneZa.ClassCalibrationSubType.SingleBPVariableArrayMSB_LSB, _
+            CalneZa.ClassCalibrationSubType.SingleBPFixedArrayByteValued
 
                 output.tipondim = 1
 
                 output.Bp1Count = FormStates(_currentIndex).CalibrationArrayElementValuesDataRow.Item("BreakPoint1_Count")
                 output.Bp2Count = 1
 
-            Case GallaNor.ClassCalibrationSubType.DoubleBPMatrixBp1ByteImplicit, _
-        GallaNor.ClassCalibrationSubType.DoubleBPMatrixBp2ByteImplicit, _
-         GallaNor.ClassCalibrationSubType.DoubleBPMatrixCore2ByteImplicit
+            Case CalneZa.ClassCalibrationSubType.DoubleBPMatrixBp1ByteImplicit, _
+        CalneZa.ClassCalibrationSubType.DoubleBPMatrixBp2ByteImplicit, _
+         CalneZa.ClassCalibrationSubType.DoubleBPMatrixCore2ByteImplicit
 
 
                 output.tipondim = 1
 
                 output.Bp1Count = FormStates(_currentIndex).CalibrationArrayElementBp1DataRow.Item("BreakPoint1_Count")
                 output.Bp2Count = 1
-            Case GallaNor.ClassCalibrationSubType.DoubleBPFixedArray, _
-            GallaNor.ClassCalibrationSubType.DoubleBPFixedArrayMSB_LSB, _
-            GallaNor.ClassCalibrationSubType.DoubleBPVariableArray, _
-            GallaNor.ClassCalibrationSubType.DoubleBPVariableArray1ByteAdressable, _
-            GallaNor.ClassCalibrationSubType.DoubleBPVariableArrayMSB_LSB
+            Case CalneZa.ClassCalibrationSubType.DoubleBPFixedArray, _
+            CalneZa.ClassCalibrationSubType.DoubleBPFixedArrayMSB_LSB, _
+            CalneZa.ClassCalibrationSubType.DoubleBPVariableArray, _
+            CalneZa.ClassCalibrationSubType.DoubleBPVariableArray1ByteAdressable, _
+            CalneZa.ClassCalibrationSubType.DoubleBPVariableArrayMSB_LSB
 
                 output.tipondim = 2
 
                 output.Bp1Count = FormStates(_currentIndex).CalibrationArrayElementValuesDataRow.Item("BreakPoint1_Count")
                 output.Bp2Count = FormStates(_currentIndex).CalibrationArrayElementValuesDataRow.Item("BreakPoint2_Count")
 
-            Case GallaNor.ClassCalibrationSubType.DoubleBPMatrixBp1Byte, _
-        GallaNor.ClassCalibrationSubType.DoubleBPMatrixBp2Byte, _
-         GallaNor.ClassCalibrationSubType.DoubleBPMatrixCore2Byte
+            Case CalneZa.ClassCalibrationSubType.DoubleBPMatrixBp1Byte, _
+        CalneZa.ClassCalibrationSubType.DoubleBPMatrixBp2Byte, _
+         CalneZa.ClassCalibrationSubType.DoubleBPMatrixCore2Byte
 
                 output.tipondim = 2
 
@@ -102,12 +103,12 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 ' The second count is read from the BreakPoint1_Count column of the Bp2 row.
                 output.Bp2Count = FormStates(_currentIndex).CalibrationArrayElementBp2DataRow.Item("BreakPoint1_Count")
 
-            Case GallaNor.ClassCalibrationSubType.OneByOneBpArray
+            Case CalneZa.ClassCalibrationSubType.OneByOneBpArray
 
-            Case GallaNor.ClassCalibrationSubType.DoubleBPMatrixBp1ByteImplicitShared
-            Case GallaNor.ClassCalibrationSubType.DoubleBPMatrixBp2ByteImplicitShared
-            Case GallaNor.ClassCalibrationSubType.DoubleMixedShift
-            Case GallaNor.ClassCalibrationSubType.DoubleBPMatrixBp2Bp3
+            Case CalneZa.ClassCalibrationSubType.DoubleBPMatrixBp1ByteImplicitShared
+            Case CalneZa.ClassCalibrationSubType.DoubleBPMatrixBp2ByteImplicitShared
+            Case CalneZa.ClassCalibrationSubType.DoubleMixedShift
+            Case CalneZa.ClassCalibrationSubType.DoubleBPMatrixBp2Bp3
         End Select
 
         output.Equispaziato = FormStates(_currentIndex).CalibrationArrayElementValuesDataRow.Item("EquiSpaced")

@@ -1,7 +1,9 @@
 Imports System.ComponentModel
 Imports TalvaLor
 Imports GallaNor
-Imports GallaNor.EvneZa
+Imports CalneZa
+Imports EvneZa = CalneZa.EvneZa
+Imports CalneZa.EvneZa
 Imports ECTColorPicker
 Imports System.Data.OleDb
 Imports DevComponents.Editors
@@ -16,7 +18,7 @@ Namespace MelriZa
 Partial Public Class Controllo_tipo_CalibrationArray
     Inherits System.Windows.Forms.UserControl
 
-    Private _descriptor As GallaNor.OggettoDescrittoreClass
+    Private _descriptor As CalneZa.OggettoDescrittoreClass
     Private _arrayContent As TalvaLor.ContenutoArray
 
 #Region "Calibrationarray"

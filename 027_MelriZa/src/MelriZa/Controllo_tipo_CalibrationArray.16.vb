@@ -10,7 +10,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
 #Region " variabili static interne visibilità generale nel controllo "
 
-    Dim curArray As GallaNor.OggettoDescrittoreClass
+    Dim curArray As CalneZa.OggettoDescrittoreClass
     Dim ContenutoArrayCorrente As TalvaLor.ContenutoArray
 
 
@@ -63,7 +63,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                     min_ = Double.MaxValue
                     max_ = Double.MinValue
 
-                    GallaNor.EvneZa.MinMaxIngCalcolato(tmpscala, curArray.BytesSingolaVar, 0, curArray.Signed, curArray.FloatValue, tmpmin, tmpmax, 0, Nothing)
+                    CalneZa.EvneZa.MinMaxIngCalcolato(tmpscala, curArray.BytesSingolaVar, 0, curArray.Signed, curArray.FloatValue, tmpmin, tmpmax, 0, Nothing)
                     ' The computed extremes can come back reversed, for instance with a negative
                     ' gain, so they are swapped. tmpmin = 100 and tmpmax = -50 give min_ = -50 and
                     ' max_ = 100.
@@ -121,7 +121,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                             ' The cell is rewritten only when its trimmed text differs from the
                             ' formatted value, which avoids needless cell updates.
-                            If GallaNor.StringModule.FORMATTA_VALORE(curgridval, appofmt) <> Trim(GetHeaderText(Row, Col)) Then ' salvo il dato alla minima modifica nella cella
+                            If CalneZa.StringModule.FORMATTA_VALORE(curgridval, appofmt) <> Trim(GetHeaderText(Row, Col)) Then ' salvo il dato alla minima modifica nella cella
                                 UpdateCalibrationCell(Row, Col, curgridval)
 
                             End If
@@ -249,7 +249,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
     Private Sub SelectColumnBreakpoints(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles Grid_New.ColumnHeaderMouseClick
         ' Grid indices are 1-based, so one is added to the 0-based header index.
         Dim itemcol As Integer = e.ColumnIndex + 1
-        Dim gl As New List(Of GallaNor.EvneZa.GridBPsIndexes)
+        Dim gl As New List(Of CalneZa.EvneZa.GridBPsIndexes)
 
 
         '3D 
@@ -258,7 +258,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         ' rows 2 through 10, which is nine entries.
         For internalrowcount As Integer = 0 To tmprowcount
 
-            Dim New_GridBPsIndexes As GallaNor.EvneZa.GridBPsIndexes = New GallaNor.EvneZa.GridBPsIndexes
+            Dim New_GridBPsIndexes As CalneZa.EvneZa.GridBPsIndexes = New CalneZa.EvneZa.GridBPsIndexes
             New_GridBPsIndexes.Bp2Index_Base1 = GetRowCount2() + internalrowcount
             New_GridBPsIndexes.Bp1Index_Base1 = itemcol
             gl.Add(New_GridBPsIndexes)
@@ -271,14 +271,14 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
     Private Sub SelectRowBreakpoints(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles Grid_New.RowHeaderMouseClick
         Dim itemrow As Integer = e.RowIndex + 1
-        Dim gl As New List(Of GallaNor.EvneZa.GridBPsIndexes)
+        Dim gl As New List(Of CalneZa.EvneZa.GridBPsIndexes)
 
         Dim tmpcolcount As Integer = GetColumnCount() - GetColumnCount2()
         ' The loop bound is inclusive, so it selects columns GetColumnCount2() through
         ' GetColumnCount().
         For internalcolcount As Integer = 0 To tmpcolcount
 
-            Dim New_GridBPsIndexes As GallaNor.EvneZa.GridBPsIndexes = New GallaNor.EvneZa.GridBPsIndexes
+            Dim New_GridBPsIndexes As CalneZa.EvneZa.GridBPsIndexes = New CalneZa.EvneZa.GridBPsIndexes
             New_GridBPsIndexes.Bp2Index_Base1 = itemrow 'sempre questo in quanto caso selezione riga 
             New_GridBPsIndexes.Bp1Index_Base1 = GetColumnCount2() + internalcolcount
             gl.Add(New_GridBPsIndexes)
@@ -560,11 +560,11 @@ Partial Public Class Controllo_tipo_CalibrationArray
             ' With Ctrl held, the clicked point is toggled: it is removed if already selected,
             ' otherwise added.
             If My.Computer.Keyboard.CtrlKeyDown Then
-                Dim Selected_GridBPsIndexes As List(Of GallaNor.EvneZa.GridBPsIndexes) = New List(Of GallaNor.EvneZa.GridBPsIndexes)
+                Dim Selected_GridBPsIndexes As List(Of CalneZa.EvneZa.GridBPsIndexes) = New List(Of CalneZa.EvneZa.GridBPsIndexes)
                 CollectSelectedBreakpoints(Selected_GridBPsIndexes)
                 Dim existsindex As Boolean = False
 
-                For Each s As GallaNor.EvneZa.GridBPsIndexes In Selected_GridBPsIndexes
+                For Each s As CalneZa.EvneZa.GridBPsIndexes In Selected_GridBPsIndexes
                     If ((s.Bp2Index_Base1 = (old_iSel_Bp2Index + extern_current_z_index)) And (s.Bp1Index_Base1 = (old_iSel_Bp1Index + extern_current_x_index))) Then
                         existsindex = True
                         ' The loop exits right after Remove, because a List enumerator throws
@@ -575,7 +575,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                     End If
                 Next
                 If Not existsindex Then
-                    Dim new_GridBPsIndexes As GallaNor.EvneZa.GridBPsIndexes = New GallaNor.EvneZa.GridBPsIndexes
+                    Dim new_GridBPsIndexes As CalneZa.EvneZa.GridBPsIndexes = New CalneZa.EvneZa.GridBPsIndexes
                     new_GridBPsIndexes.Bp2Index_Base1 = old_iSel_Bp2Index + extern_current_z_index
                     new_GridBPsIndexes.Bp1Index_Base1 = old_iSel_Bp1Index + extern_current_x_index
                     Selected_GridBPsIndexes.Add(new_GridBPsIndexes)
@@ -708,7 +708,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             RemoveHandler StripGrafico.Resize, AddressOf OnProportionsUpdated
             RemoveHandler StripGrafico.KeyDown, AddressOf HandleEditorKeyDown
         Catch ex As Exception
-            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
         End Try
         AddHandler StripGrafico.MouseDoubleClick, AddressOf OnBlankEvent
         AddHandler StripGrafico.Enter, AddressOf UpdateMenuButtonStates

@@ -1,6 +1,7 @@
 Imports TalvaLor
 Imports GallaNor
-Imports GallaNor.CommonModuleAC
+Imports CalneZa
+Imports CalneZa.CommonModuleAC
 Imports W7kHE9rWcbWLx9JQ3mTM
 
 Namespace MelriZa

@@ -5,7 +5,7 @@ Imports Nevron.Chart.WinForm
 Imports Nevron.Dom
 Imports Nevron.GraphicsCore
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
 Imports RemoteDeviceManagementStartStop
 
 Namespace MelriZa

@@ -2,10 +2,10 @@ Imports TalvaLor.CtrlWinClass
 Imports DorroLio.NewDataSetTableAdapters
 Imports ECTSCLibrary
 Imports System.Drawing.Color
-Imports GallaNor
-Imports GallaNor.ECTConst
+Imports CalneZa
+Imports CalneZa.ECTConst
 Imports ECTSCLibrary.KeyCommandCode
-Imports GallaNor.EvneZa
+Imports CalneZa.EvneZa
 Imports TalvaLor
 Imports TalvaLor.Classe_3DRenderControl
 Imports ECTSCLibrary2

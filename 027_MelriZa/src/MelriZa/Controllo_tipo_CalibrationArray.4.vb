@@ -1,8 +1,9 @@
 #Region " IMPORTS "
 
-Imports GallaNor.CommonModuleAC
+Imports CalneZa.CommonModuleAC
 Imports TalvaLor.ECTBaseInterface
 Imports GallaNor
+Imports CalneZa
 Imports TalvaLor
 Imports W7kHE9rWcbWLx9JQ3mTM
 Imports AppContext
@@ -71,9 +72,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
                     Indice(i, j) = False
                     If (i <> 0) Or (j <> 0) Then
                         If (i = 0) Or (j = 0) Then
-                            SetCellColor(i, j, GallaNor.ECTConst.COLORE_INTESTAZIONI, Indice(i, j), bErrore)
+                            SetCellColor(i, j, CalneZa.ECTConst.COLORE_INTESTAZIONI, Indice(i, j), bErrore)
                         Else
-                            SetCellColor(i, j, GallaNor.ECTConst.COLORE_VALORI, Indice(i, j), bErrore)
+                            SetCellColor(i, j, CalneZa.ECTConst.COLORE_VALORI, Indice(i, j), bErrore)
                         End If
                         If Indice(i, j) Then
                             Stato = True
@@ -86,7 +87,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             ' With a single row, header cell (1, 0) is always given the header colour and is
             ' always repainted, whether or not SetCellColor changed it.
             If NRighe = 1 Then
-                ContArray.Vettore_colori(0, 1, 0) = GallaNor.ECTConst.COLORE_INTESTAZIONI
+                ContArray.Vettore_colori(0, 1, 0) = CalneZa.ECTConst.COLORE_INTESTAZIONI
                 Indice(1, 0) = True
             End If
 
@@ -256,9 +257,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
             Dim ColoreModif As Color
             If ContArray.Vettore_default(0, r, c) < ContArray.Vettore_visualizzato(0, r, c) Then
-                ColoreModif = GallaNor.ECTConst.COLORE_MODIFICHE_PLUS
+                ColoreModif = CalneZa.ECTConst.COLORE_MODIFICHE_PLUS
             Else
-                ColoreModif = GallaNor.ECTConst.COLORE_MODIFICHE_MINUS
+                ColoreModif = CalneZa.ECTConst.COLORE_MODIFICHE_MINUS
             End If
 
             If ContArray.Vettore_colori(0, r, c) <> ColoreModif Then

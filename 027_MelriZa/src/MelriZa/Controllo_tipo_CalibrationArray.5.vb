@@ -1,4 +1,4 @@
-Imports GallaNor.EvneZa
+Imports CalneZa.EvneZa
 Imports TalvaLor
 
 Imports DevComponents.DotNetBar.SuperGrid
@@ -16,7 +16,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
     ''' <summary>
     ''' Descriptor whose Bp1Count and Bp2Count are passed to GridFilterService for each edit.
     ''' </summary>
-    Private myOwnDeviceDescriptor As GallaNor.OggettoDescrittoreClass
+    Private myOwnDeviceDescriptor As CalneZa.OggettoDescrittoreClass
 
     Private MyContentClass As ContenutoArray
 
@@ -42,7 +42,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         Try
             win_class = App.DeviceStatus.CalibrationTools.FindControlByKey(Me.CtrlWinKey, False)
         Catch ex As Exception
-            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
             Exit Sub
         End Try
 
@@ -295,7 +295,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                                     End If
 
                                 Catch ex As Exception
-                                    GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                                    CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                                 End Try
 
                                 Me.StripGrafico.Refresh()
@@ -312,9 +312,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                 ' A Disordered table is downgraded to Corrupted and the grid split is hidden.
                 ' Nothing here turns it back on or restores the level.
-                If (Stability = GallaNor.ECTConst.ArrayStabilitylevels.Disordered) Then
+                If (Stability = CalneZa.ECTConst.ArrayStabilitylevels.Disordered) Then
 
-                    Stability = GallaNor.ECTConst.ArrayStabilitylevels.Corrupted
+                    Stability = CalneZa.ECTConst.ArrayStabilitylevels.Corrupted
 
                     SplitGridE2D.Visible = False
 
@@ -373,7 +373,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                                 End If
 
                             Catch ex As Exception
-                                GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                                CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                             End Try
 
                             Me.StripGrafico.Refresh()
@@ -463,7 +463,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         Try
             win_class = App.DeviceStatus.CalibrationTools.FindControlByKey(Me.CtrlWinKey, False)
         Catch ex As Exception
-            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
             Exit Sub
         End Try
 

@@ -1,7 +1,7 @@
 Imports TalvaLor
-Imports GallaNor.CommonModuleAC
+Imports CalneZa.CommonModuleAC
 Imports DorroLio
-Imports GallaNor
+Imports CalneZa
 Imports GallaNor.GridModule
 Imports GallaNor.SharedModule
 Imports W7kHE9rWcbWLx9JQ3mTM

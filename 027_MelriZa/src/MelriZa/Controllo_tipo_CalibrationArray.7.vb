@@ -1,7 +1,7 @@
 Imports DevComponents.DotNetBar
-Imports GallaNor.EvneZa
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.StringModule
+Imports CalneZa.EvneZa
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.StringModule
 Imports GallaNor.BitFunctionsModule
 Imports GallaNor.BinaryStringFunctionsModule
 Imports DorroLio.DbDataController
@@ -60,7 +60,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             ' Returns the 1-based column number, or 0 when the grid throws.
             Return Grid_New.FirstDisplayedScrollingColumnIndex + 1
         Catch ex As Exception
-            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
             Return 0
         End Try
 
@@ -75,14 +75,14 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 '13.05
                 Grid_New.FirstDisplayedScrollingColumnIndex = colonna - 1
             Catch ex As Exception
-                GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
             End Try
 
         Else
             Try
                 Grid_New.FirstDisplayedScrollingColumnIndex = Grid_New.CurrentCell.ColumnIndex
             Catch ex As Exception
-                GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
             End Try
         End If
 

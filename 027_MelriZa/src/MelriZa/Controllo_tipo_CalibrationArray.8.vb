@@ -1,10 +1,11 @@
-Imports GallaNor.EvneZa
+Imports CalneZa.EvneZa
 Imports TalvaLor.Costanti
 Imports vb = Microsoft.VisualBasic
 
 
 Imports System.Data.SqlClient
 Imports GallaNor
+Imports CalneZa
 Namespace MelriZa
 Partial Public Class Controllo_tipo_CalibrationArray
     Inherits UserControl

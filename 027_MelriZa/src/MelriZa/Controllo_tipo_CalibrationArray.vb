@@ -1,5 +1,5 @@
-Imports GallaNor
-Imports GallaNor.EvneZa
+Imports CalneZa
+Imports CalneZa.EvneZa
 Imports TalvaLor
 
 Namespace MelriZa

@@ -1,4 +1,4 @@
-Imports GallaNor.FontModule
+Imports CalneZa.FontModule
 Imports W7kHE9rWcbWLx9JQ3mTM
 
 Namespace MelriZa

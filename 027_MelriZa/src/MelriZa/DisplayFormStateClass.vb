@@ -49,7 +49,7 @@ Public Class DisplayFormStateClass
             Return True
         End If
 
-        If UCase(GallaNor.FileModule.GetFileWithoutExt(update_controllo_da_vettore_DbDeviceDiverso.FullPathDatabaseName)) <> UCase(GallaNor.FileModule.GetFileWithoutExt(FullPathDeviceName)) Or update_controllo_da_vettore_DbDeviceDiverso.Dataset Is Nothing Then
+        If UCase(CalneZa.FileModule.GetFileWithoutExt(update_controllo_da_vettore_DbDeviceDiverso.FullPathDatabaseName)) <> UCase(CalneZa.FileModule.GetFileWithoutExt(FullPathDeviceName)) Or update_controllo_da_vettore_DbDeviceDiverso.Dataset Is Nothing Then
             ' The views are cleared before the old Dataset is disposed, so the next view call
             ' rebuilds them on the new tables rather than on disposed ones.
             update_controllo_da_vettore_DbDeviceDiverso.Channel_Base_View = Nothing
@@ -193,9 +193,9 @@ Public Class DisplayFormStateClass
 
     Public ComunicazioneInFail As Boolean
 
-    Public CalibrazionePassaggio As GallaNor.EvneZa.PassaggioDatiEditazioneCalibrazione
+    Public CalibrazionePassaggio As CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione
 
-    Public Base As GallaNor.CalibrationInfoType
+    Public Base As CalneZa.CalibrationInfoType
     Public CalibrationListType As Integer
     Public CalibrationSharedAxesBased As Boolean
 
@@ -213,7 +213,7 @@ Public Class DisplayFormStateClass
     Public CalibrationArrayElementFormula1DataRow As DataRow
     Public CalibrationArrayElementFormula2DataRow As DataRow
     Public CalibrationArrayElementIncrementVDataRow As DataRow
-    Public ListaVariabiliFormule As Dictionary(Of String, GallaNor.CalibrationValueStructureAndContent)
+    Public ListaVariabiliFormule As Dictionary(Of String, CalneZa.CalibrationValueStructureAndContent)
     Public FormuleCaricate As Boolean
     Public CalibrationBpAreSortable As Boolean
 
@@ -297,7 +297,7 @@ Public Class DisplayFormStateClass
         FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = False
         ComunicazioneInFail = False
         CalibrazionePassaggio.Initialize()
-        Base = New GallaNor.CalibrationInfoType
+        Base = New CalneZa.CalibrationInfoType
         CalibrationListType = 0
 
         'calibration variables
@@ -340,7 +340,7 @@ Public Class DisplayFormStateClass
         selchange_proibito = False
         ' A fresh dictionary drops all earlier formula variables. It is paired with
         ' FormuleCaricate = False.
-        ListaVariabiliFormule = New Dictionary(Of String, GallaNor.CalibrationValueStructureAndContent)
+        ListaVariabiliFormule = New Dictionary(Of String, CalneZa.CalibrationValueStructureAndContent)
         FormuleCaricate = False
     End Sub
 

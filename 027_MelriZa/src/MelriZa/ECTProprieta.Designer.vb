@@ -3,7 +3,7 @@ Imports ECTGraph
 Imports GallaNor.ECTIOStrumenti
 Imports System.Resources
 Imports ECTLowClassLibrary.clsErroriCatchNeiThread
-Imports GallaNor.EvneZa
+Imports CalneZa.EvneZa
 Imports TalvaLor.ClsObjectSerialize
 Imports System.Reflection
 Imports ECTLowClassLibrary.ClsTipiPerComputerNonDefiniti
@@ -123,7 +123,7 @@ Namespace MelriZa
             grid.CurrentCell = grid.Rows(xy.Y).Cells(xy.X)
           End If
         Catch ex As Exception
-          GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+          CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
         End Try
         Me.Enabled = wasenabled
       End If
@@ -181,7 +181,7 @@ Namespace MenuHelpers
       Dim OutMenuItem_str As String = ""
       Dim menuDefinition_str As String = ""
       menuDefinition_str = "L" & Trim(Str(SharedState.ThresholdLevel))
-      OutMenuItem_str = GallaNor.EvneZa.GetMenuItem(gLW5RSrSGkRMrniuSOLR.AppContext.wizard_MenuxmlFILE, wizard_MenuDefinition_str, menuDefinition_str, parametri_str, "", Nothing, False)
+      OutMenuItem_str = CalneZa.EvneZa.GetMenuItem(gLW5RSrSGkRMrniuSOLR.AppContext.wizard_MenuxmlFILE, wizard_MenuDefinition_str, menuDefinition_str, parametri_str, "", Nothing, False)
       Return OutMenuItem_str
     End Function
 

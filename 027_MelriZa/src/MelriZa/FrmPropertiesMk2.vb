@@ -1,6 +1,6 @@
 Imports System.Windows.Forms
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
 Imports W7kHE9rWcbWLx9JQ3mTM
 Imports qIvtJsrW8v5l3pMirm7C
 Imports App.DeviceStatus
@@ -20,7 +20,7 @@ Partial Public Class frmProperties
     ''' column. As a Byte it ranges from 0 to 255.
     ''' </summary>
     Dim column As Byte
-    Dim tGriDDBs As GallaNor.DBDataGridView
+    Dim tGriDDBs As CalneZa.DBDataGridView
     Private Sub HandleFormLoad(b As Object, e As EventArgs)
         Dim fsize As Single
         Dim controllo As System.Type
@@ -114,7 +114,7 @@ Partial Public Class frmProperties
     ''' True only for a non-null grid whose row exists and is visible; callers use it to skip hidden
     ''' or absent rows. Row numbers are expected to be non-negative.
     ''' </summary>
-    Public Function EnabledRow(ByVal Gridda As GallaNor.DBDataGridView, ByVal Riga As Integer) As Boolean
+    Public Function EnabledRow(ByVal Gridda As CalneZa.DBDataGridView, ByVal Riga As Integer) As Boolean
         If Gridda IsNot Nothing Then
             If Gridda.Rows.Count > Riga Then
                 If Gridda.Rows(Riga).Visible Then

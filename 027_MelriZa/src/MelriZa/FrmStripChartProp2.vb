@@ -1,10 +1,10 @@
 Imports DevComponents.DotNetBar.SuperGrid
-Imports GallaNor.EvneZa
-Imports GallaNor.StringModule
-Imports GallaNor.FormAndControlModule
-Imports GallaNor.CommonModuleAC
+Imports CalneZa.EvneZa
+Imports CalneZa.StringModule
+Imports CalneZa.FormAndControlModule
+Imports CalneZa.CommonModuleAC
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
 Imports App.DeviceStatus
 Imports W7kHE9rWcbWLx9JQ3mTM
 Imports StripChartRefresh
@@ -44,7 +44,7 @@ Public Class FrmStripChartProp2
         CanLoad = False
 
         ' Carica le lingue
-        Call GallaNor.EvneZa.Carico_lingua_form(AppContext.LinguaInEsecuzione, AppState.OperatorName, Me, Me.Name, False)
+        Call CalneZa.EvneZa.Carico_lingua_form(AppContext.LinguaInEsecuzione, AppState.OperatorName, Me, Me.Name, False)
 
         AddMeasure.Text = AppContext.TRMan("frmWinEditor", "WINEDITOR_POPUP_MEASURE", Nothing)
         AddMemoryAddress.Text = AppContext.TRMan("frmWinEditor", "WINEDITOR_POPUP_MEMORYADDRESS", Nothing)
@@ -407,7 +407,7 @@ Public Class FrmStripChartProp2
                         AppState.ItemControllers(NumTask).SetTriggers(True)
                     End If
                 End If
-                ElementiGrid.Rows(e.RowIndex).Cells("MinimumC").Value = GallaNor.StringModule.NUM_to_STRINGA_formato(CW.Custom_TEXTCONTROL_LimMinimum_ING_scaled, CW.CustomFormat)
+                ElementiGrid.Rows(e.RowIndex).Cells("MinimumC").Value = CalneZa.StringModule.NUM_to_STRINGA_formato(CW.Custom_TEXTCONTROL_LimMinimum_ING_scaled, CW.CustomFormat)
             Case ElementiGrid.Columns("MaximumC").Index
                 If wmin < wmax Then
                     If CW.Custom_TEXTCONTROL_LimMaximum_ING_scaled <> wmax Then
@@ -415,7 +415,7 @@ Public Class FrmStripChartProp2
                         AppState.ItemControllers(NumTask).SetTriggers(True)
                     End If
                 End If
-                ElementiGrid.Rows(e.RowIndex).Cells("MaximumC").Value = GallaNor.StringModule.NUM_to_STRINGA_formato(CW.Custom_TEXTCONTROL_LimMaximum_ING_scaled, CW.CustomFormat)
+                ElementiGrid.Rows(e.RowIndex).Cells("MaximumC").Value = CalneZa.StringModule.NUM_to_STRINGA_formato(CW.Custom_TEXTCONTROL_LimMaximum_ING_scaled, CW.CustomFormat)
             Case Else
         End Select
 
@@ -443,8 +443,8 @@ Public Class FrmStripChartProp2
                     If CW.AlignToDB Then
                         CW.Custom_TEXTCONTROL_LimMinimum_ING_scaled = CW.DtbLimMinimum_ING_scaled
                         CW.Custom_TEXTCONTROL_LimMaximum_ING_scaled = CW.DtbLimMaximum_ING_scaled
-                        ElementiGrid.Rows(e.RowIndex).Cells("MinimumC").Value = GallaNor.StringModule.NUM_to_STRINGA_formato(CW.Custom_TEXTCONTROL_LimMinimum_ING_scaled, CW.CustomFormat)
-                        ElementiGrid.Rows(e.RowIndex).Cells("MaximumC").Value = GallaNor.StringModule.NUM_to_STRINGA_formato(CW.Custom_TEXTCONTROL_LimMaximum_ING_scaled, CW.CustomFormat)
+                        ElementiGrid.Rows(e.RowIndex).Cells("MinimumC").Value = CalneZa.StringModule.NUM_to_STRINGA_formato(CW.Custom_TEXTCONTROL_LimMinimum_ING_scaled, CW.CustomFormat)
+                        ElementiGrid.Rows(e.RowIndex).Cells("MaximumC").Value = CalneZa.StringModule.NUM_to_STRINGA_formato(CW.Custom_TEXTCONTROL_LimMaximum_ING_scaled, CW.CustomFormat)
                         ElementiGrid.Rows(e.RowIndex).Cells("MinimumC").ReadOnly = True
                         ElementiGrid.Rows(e.RowIndex).Cells("MinimumC").Style.BackColor = System.Drawing.Color.Gray
                         ElementiGrid.Rows(e.RowIndex).Cells("MaximumC").ReadOnly = True
@@ -599,8 +599,8 @@ Public Class FrmStripChartProp2
                     If CW.AlignToDB Then
                         CW.Custom_TEXTCONTROL_LimMinimum_ING_scaled = CW.DtbLimMinimum_ING_scaled
                         CW.Custom_TEXTCONTROL_LimMaximum_ING_scaled = CW.DtbLimMaximum_ING_scaled
-                        gr.Cells("MinimumCS").Value = GallaNor.StringModule.NUM_to_STRINGA_formato(CW.Custom_TEXTCONTROL_LimMinimum_ING_scaled, CW.CustomFormat)
-                        gr.Cells("MaximumCS").Value = GallaNor.StringModule.NUM_to_STRINGA_formato(CW.Custom_TEXTCONTROL_LimMaximum_ING_scaled, CW.CustomFormat)
+                        gr.Cells("MinimumCS").Value = CalneZa.StringModule.NUM_to_STRINGA_formato(CW.Custom_TEXTCONTROL_LimMinimum_ING_scaled, CW.CustomFormat)
+                        gr.Cells("MaximumCS").Value = CalneZa.StringModule.NUM_to_STRINGA_formato(CW.Custom_TEXTCONTROL_LimMaximum_ING_scaled, CW.CustomFormat)
                         gr.Cells("MinimumCS").ReadOnly = True
                         gr.Cells("MinimumCS").CellStyles.Default.Background.Color1 = System.Drawing.Color.Gray
                         gr.Cells("MaximumCS").ReadOnly = True
@@ -649,7 +649,7 @@ Public Class FrmStripChartProp2
                         AppState.ItemControllers(NumTask).SetTriggers(True)
                     End If
                 End If
-                gr.Cells("MinimumCS").Value = GallaNor.StringModule.NUM_to_STRINGA_formato(CW.Custom_TEXTCONTROL_LimMinimum_ING_scaled, CW.CustomFormat)
+                gr.Cells("MinimumCS").Value = CalneZa.StringModule.NUM_to_STRINGA_formato(CW.Custom_TEXTCONTROL_LimMinimum_ING_scaled, CW.CustomFormat)
 
             Case CType(sender, SuperGridControl).PrimaryGrid.Columns("MaximumCS").ColumnIndex
                 Try
@@ -669,7 +669,7 @@ Public Class FrmStripChartProp2
                         AppState.ItemControllers(NumTask).SetTriggers(True)
                     End If
                 End If
-                gr.Cells("MaximumCS").Value = GallaNor.StringModule.NUM_to_STRINGA_formato(CW.Custom_TEXTCONTROL_LimMaximum_ING_scaled, CW.CustomFormat)
+                gr.Cells("MaximumCS").Value = CalneZa.StringModule.NUM_to_STRINGA_formato(CW.Custom_TEXTCONTROL_LimMaximum_ING_scaled, CW.CustomFormat)
             Case Else
         End Select
     End Sub

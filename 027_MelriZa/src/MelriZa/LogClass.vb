@@ -1,6 +1,7 @@
 Imports TalvaLor
 Imports DorroLio
 Imports GallaNor
+Imports CalneZa
 Imports MelriZa
 
 
@@ -390,7 +391,7 @@ Public Class LogClass
                     If Not MidSave And Not Splitted Then
                         AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, SezioneLog, "Directory", FileModule.GetPath(finalETLFileName), False, False)
                         Try
-                            GallaNor.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("LogDirectory", FileModule.GetPath(finalETLFileName))
+                            CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("LogDirectory", FileModule.GetPath(finalETLFileName))
                         Catch ex As Exception
                             SuperDebugPrint(ex.Message)
                         End Try
@@ -484,7 +485,7 @@ Public Class LogClass
                         If Not MidSave And Not Splitted Then
                             AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "ManualLog", "Directory", FileModule.GetPath(finalEBLFileName), False, False)
                             Try
-                                GallaNor.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("ManualLogDirectory", FileModule.GetPath(finalEBLFileName))
+                                CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("ManualLogDirectory", FileModule.GetPath(finalEBLFileName))
                             Catch ex As Exception
                                 SuperDebugPrint(ex.Message)
                             End Try
@@ -493,7 +494,7 @@ Public Class LogClass
                         If Not MidSave And Not Splitted Then
                             AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "BackGroundLog", "Directory", FileModule.GetPath(finalEBLFileName), False, False)
                             Try
-                                GallaNor.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("BackGroundLogDirectory", FileModule.GetPath(finalEBLFileName))
+                                CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("BackGroundLogDirectory", FileModule.GetPath(finalEBLFileName))
                             Catch ex As Exception
                                 SuperDebugPrint(ex.Message)
                             End Try
@@ -502,7 +503,7 @@ Public Class LogClass
                         If Not MidSave And Not Splitted Then
                             AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "Directory", FileModule.GetPath(finalEBLFileName), False, False)
                             Try
-                                GallaNor.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("LogDirectory", FileModule.GetPath(finalEBLFileName))
+                                CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("LogDirectory", FileModule.GetPath(finalEBLFileName))
                             Catch ex As Exception
                                 SuperDebugPrint(ex.Message)
                             End Try
@@ -551,7 +552,7 @@ Public Class LogClass
                     If Not MidSave And Not Splitted Then
                         AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "ManualLog", "Directory", FileModule.GetPath(finalMDFFileName), False, False)
                         Try
-                            GallaNor.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("ManualLogDirectory", FileModule.GetPath(finalMDFFileName))
+                            CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("ManualLogDirectory", FileModule.GetPath(finalMDFFileName))
                         Catch ex As Exception
                             SuperDebugPrint(ex.Message)
                         End Try
@@ -560,7 +561,7 @@ Public Class LogClass
                     If Not MidSave And Not Splitted Then
                         AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "BackGroundLog", "Directory", FileModule.GetPath(finalMDFFileName), False, False)
                         Try
-                            GallaNor.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("BackGroundLogDirectory", FileModule.GetPath(finalMDFFileName))
+                            CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("BackGroundLogDirectory", FileModule.GetPath(finalMDFFileName))
                         Catch ex As Exception
                             SuperDebugPrint(ex.Message)
                         End Try
@@ -569,7 +570,7 @@ Public Class LogClass
                     If Not MidSave And Not Splitted Then
                         AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "Directory", FileModule.GetPath(finalMDFFileName), False, False)
                         Try
-                            GallaNor.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("LogDirectory", FileModule.GetPath(finalMDFFileName))
+                            CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("LogDirectory", FileModule.GetPath(finalMDFFileName))
                         Catch ex As Exception
                             SuperDebugPrint(ex.Message)
                         End Try

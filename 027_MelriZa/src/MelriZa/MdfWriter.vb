@@ -2,7 +2,7 @@ Imports Microsoft.VisualBasic.Strings
 Imports Microsoft.VisualBasic.FileIO.FileSystem
 Imports System.IO
 Imports ECTSCLibrary2
-Imports GallaNor
+Imports CalneZa
 
 Namespace MelriZa
 ''' <summary>

@@ -1,5 +1,5 @@
 Imports System.Runtime.InteropServices
-Imports GallaNor
+Imports CalneZa
 Imports W7kHE9rWcbWLx9JQ3mTM
 Imports DisplayInterop
 

@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 Imports AppContext
 Imports W7kHE9rWcbWLx9JQ3mTM
 

@@ -202,7 +202,7 @@ Partial Public Class frmDeviceChannel
         ApplicationRuntime.PollingModule.WaitForPendingWorker()
 
 
-        GallaNor.EvneZa.Carico_lingua_form(AppContext.AppContext.LanguageFile, OperatorName, Me, Me.Name, False)
+        CalneZa.EvneZa.Carico_lingua_form(AppContext.AppContext.LanguageFile, OperatorName, Me, Me.Name, False)
 
         LangNameColumn = "VarNameL" & Trim(Str(ThresholdLevel))
         LangDescColumn = "DescL" & Trim(Str(ThresholdLevel))
@@ -518,7 +518,7 @@ Partial Public Class frmDeviceChannel
                                             ' "/" is floating-point division and CInt rounds half
                                             ' to even. A parsed value of 20 gives 2.5, which
                                             ' becomes 2, and 28 gives 3.5, which becomes 4.
-                                            DeviceEfi_MD = CInt(GallaNor.StringModule.ValEsa(iDeviceID) / 8)
+                                            DeviceEfi_MD = CInt(CalneZa.StringModule.ValEsa(iDeviceID) / 8)
 
                                             strdeviceEFIDID = "0x" & Hex(DeviceEfi_MD)
 
@@ -538,7 +538,7 @@ Partial Public Class frmDeviceChannel
                                     Else
                                         For Each iDeviceID As String In arrIDCanMD
                                             Dim DeviceEfi_MD As Integer
-                                            DeviceEfi_MD = CInt(GallaNor.StringModule.ValEsa(iDeviceID) / 8)
+                                            DeviceEfi_MD = CInt(CalneZa.StringModule.ValEsa(iDeviceID) / 8)
 
                                             strdeviceEFIDID = "0x" & Hex(DeviceEfi_MD)
 
@@ -555,7 +555,7 @@ Partial Public Class frmDeviceChannel
                                         For Each iDeviceID As String In arrIDCanMD
                                             Dim DeviceEFI_MD As Integer
 
-                                            DeviceEFI_MD = CInt(GallaNor.StringModule.ValEsa(iDeviceID) / 8)
+                                            DeviceEFI_MD = CInt(CalneZa.StringModule.ValEsa(iDeviceID) / 8)
 
                                             strdeviceEFIDID = "0x" & Hex(DeviceEFI_MD)
 
@@ -574,7 +574,7 @@ Partial Public Class frmDeviceChannel
                                     For Each iDeviceID As String In arrIDCanMD
                                         Dim DeviceEFI_MD As Integer
 
-                                        DeviceEFI_MD = CInt(GallaNor.StringModule.ValEsa(iDeviceID) / 8)
+                                        DeviceEFI_MD = CInt(CalneZa.StringModule.ValEsa(iDeviceID) / 8)
 
                                         strdeviceEFIDID = "0x" & Hex(DeviceEFI_MD)
 
@@ -627,7 +627,7 @@ Partial Public Class frmDeviceChannel
             End If
         Next
 
-        GallaNor.FormAndControlModule.CorreggiRappresentazioneVerticalScrollBarDataGridView(ListaDevice)
+        CalneZa.FormAndControlModule.CorreggiRappresentazioneVerticalScrollBarDataGridView(ListaDevice)
 
         bCreaDataGrid = False
     End Sub
@@ -722,7 +722,7 @@ Partial Public Class frmDeviceChannel
 
 
         'vecchia chiave lista: file string
-        If Not UCase(GallaNor.FileModule.GetFileWithoutExt(update_controllo_da_vettore_DbDeviceDiverso.FullPathDatabaseName)) = UCase(GallaNor.FileModule.GetFileWithoutExt(Dtbname)) Or update_controllo_da_vettore_DbDeviceDiverso.Dataset Is Nothing Then
+        If Not UCase(CalneZa.FileModule.GetFileWithoutExt(update_controllo_da_vettore_DbDeviceDiverso.FullPathDatabaseName)) = UCase(CalneZa.FileModule.GetFileWithoutExt(Dtbname)) Or update_controllo_da_vettore_DbDeviceDiverso.Dataset Is Nothing Then
             'svuoto la precedente datatable
             update_controllo_da_vettore_DbDeviceDiverso.Calibration_Base_View = Nothing
             update_controllo_da_vettore_DbDeviceDiverso.Channel_Base_View = Nothing
@@ -882,8 +882,8 @@ Partial Public Class frmDeviceChannel
                 Else
 
                     GroupsTable = CurrentDeviceDataSet.Tables("Groups").Copy
-                    GallaNor.DataSetUtilitiesModule.CopyTables(CurrentDeviceDataSet.Tables("Groups"), GroupsTable, "")
-                    GallaNor.DataSetUtilitiesModule.DataTableSelect(GroupsTable, "Visible = True", "ID")
+                    CalneZa.DataSetUtilitiesModule.CopyTables(CurrentDeviceDataSet.Tables("Groups"), GroupsTable, "")
+                    CalneZa.DataSetUtilitiesModule.DataTableSelect(GroupsTable, "Visible = True", "ID")
                     ' In calibration mode with no descriptor chosen, the pruning is skipped and
                     ' every group is kept.
                     If CurrentConfig.CalibrationMode AndAlso ListaDescrittori.Text = "" Then

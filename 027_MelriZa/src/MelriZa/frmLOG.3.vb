@@ -1,8 +1,8 @@
 #Region "Imports"
 
-Imports GallaNor.FormAndControlModule
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.BriraLix
+Imports CalneZa.FormAndControlModule
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.BriraLix
 Imports DorroLio
 Imports System.IO
 Imports System.Collections.Generic
@@ -12,7 +12,7 @@ Imports System.Windows
 Imports System.Windows.Forms
 Imports ECTSCLibrary
 Imports TalvaLor
-Imports GallaNor.StringModule
+Imports CalneZa.StringModule
 Imports ECTSCLibrary2.FileSystem
 
 #End Region

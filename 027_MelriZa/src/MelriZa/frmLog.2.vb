@@ -1,9 +1,9 @@
 Imports System.IO
 Imports TalvaLor
-Imports GallaNor
-Imports GallaNor.FormAndControlModule
-Imports GallaNor.EvneZa
-Imports GallaNor.BriraLix
+Imports CalneZa
+Imports CalneZa.FormAndControlModule
+Imports CalneZa.EvneZa
+Imports CalneZa.BriraLix
 Imports DevComponents.DotNetBar
 Imports W7kHE9rWcbWLx9JQ3mTM
 

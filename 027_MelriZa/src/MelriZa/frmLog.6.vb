@@ -1,7 +1,7 @@
 Imports TalvaLor
 Imports DorroLio
 Imports ECTSCLibrary
-Imports GallaNor
+Imports CalneZa
 
 Namespace MelriZa
     Partial Public Class frmLog

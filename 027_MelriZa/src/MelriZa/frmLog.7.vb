@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 
 Namespace MelriZa
 Partial Public Class frmLog

@@ -2,7 +2,7 @@ Imports System.ComponentModel
 Imports System.IO.Ports
 Imports System.Runtime.InteropServices
 Imports DevComponents.DotNetBar
-Imports GallaNor
+Imports CalneZa
 Imports ApplicationRuntime
 Imports DisplayWorkspace
 Imports App.DeviceStatus
@@ -117,7 +117,7 @@ Public Class frmMDI
         ' block therefore runs once, on the first Shown.
         If AppContext.AppContext.FormLoaded And Not AppContext.AppContext.FormFirstLoaded Then
 
-            If GallaNor.BriraLix.GetFreezeRayStatus Then
+            If CalneZa.BriraLix.GetFreezeRayStatus Then
 
                 'RIPRISTINO WORKSPACE FROM BACK UP
                 Dim currentSession As New DataSet

@@ -1,7 +1,7 @@
 #Region "Imports"
 
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
 Imports DorroLio
 Imports RemoteDeviceManagementInterface
 Imports ECTSCLibrary
@@ -62,7 +62,7 @@ Namespace MelriZa
             ' This is set after the address is recomputed, so the typed size is the last value
             ' written.
             RifCtlSrc.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible) = DimensioneMemoria2
-            If RifCtlSrc.VarAddressAndSize.VarSource.Type = GallaNor.ECTConst.AddressType.Variable Then RifCtlSrc.VarAddressAndSize.VarSource.VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible) = DimensioneMemoria2
+            If RifCtlSrc.VarAddressAndSize.VarSource.Type = CalneZa.ECTConst.AddressType.Variable Then RifCtlSrc.VarAddressAndSize.VarSource.VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible) = DimensioneMemoria2
 
             ' The check runs before the new address is written back, since it compares the clone
             ' with the still unchanged active control.
@@ -72,12 +72,12 @@ Namespace MelriZa
                 FormController.ActiveControl.LarghezzaTestoV = 0
                 _hasChanges = True
             End If
-            If Not gLW5RSrSGkRMrniuSOLR.AppContext.ElfCommAllInOne(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Or RifCtlSrc.VarAddressAndSize.VarSource.Type = GallaNor.ECTConst.AddressType.StaticTable Then 'Se FullAddress-><0x00000000> altrimenti <Testo Link>
+            If Not gLW5RSrSGkRMrniuSOLR.AppContext.ElfCommAllInOne(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Or RifCtlSrc.VarAddressAndSize.VarSource.Type = CalneZa.ECTConst.AddressType.StaticTable Then 'Se FullAddress-><0x00000000> altrimenti <Testo Link>
                 ' Hex gives upper case with no leading zeros, so address 6699 becomes "0x1A2B".
                 FormController.ActiveControl.CustomTitle = "0x" & Hex(RifCtlSrc.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).ReadOnlyAddressValue())
                 ' Str puts a leading space before positive numbers and Trim drops it, so index 5
                 ' gives "0x1A2B(*5)".
-                If RifCtlSrc.VarAddressAndSize.VarSource.Type = GallaNor.ECTConst.AddressType.StaticTable Then FormController.ActiveControl.CustomTitle = FormController.ActiveControl.CustomTitle & "(*" & Trim(Str(RifCtlSrc.VarAddressAndSize.VarSource.StaticTableIndex)) & ")" 'Il numero nella tabella!!!!!
+                If RifCtlSrc.VarAddressAndSize.VarSource.Type = CalneZa.ECTConst.AddressType.StaticTable Then FormController.ActiveControl.CustomTitle = FormController.ActiveControl.CustomTitle & "(*" & Trim(Str(RifCtlSrc.VarAddressAndSize.VarSource.StaticTableIndex)) & ")" 'Il numero nella tabella!!!!!
             Else
                 FormController.ActiveControl.CustomTitle = Src
             End If
@@ -202,9 +202,9 @@ Namespace MelriZa
             _appearanceGrid.Rows(1).Cells(_TmpColumnIndex).Tag = FormController.ActiveControl.Fonte
             _appearanceGrid.Rows(1).Visible = True
 
-            _appearanceGrid.Rows(3).Cells(_TmpColumnIndex).Style.BackColor = GallaNor.FormAndControlModule.GetNETColorFromInt(FormController.ActiveControl.CustomValueForecolor)
+            _appearanceGrid.Rows(3).Cells(_TmpColumnIndex).Style.BackColor = CalneZa.FormAndControlModule.GetNETColorFromInt(FormController.ActiveControl.CustomValueForecolor)
             _appearanceGrid.Rows(3).Visible = True
-            _appearanceGrid.Rows(5).Cells(_TmpColumnIndex).Style.BackColor = GallaNor.FormAndControlModule.GetNETColorFromInt(FormController.ActiveControl.CustomValueBackcolor)
+            _appearanceGrid.Rows(5).Cells(_TmpColumnIndex).Style.BackColor = CalneZa.FormAndControlModule.GetNETColorFromInt(FormController.ActiveControl.CustomValueBackcolor)
             _appearanceGrid.Rows(5).Visible = True
 
             FormController.ColumnVisibility(11) = True '*** FORE COLOR

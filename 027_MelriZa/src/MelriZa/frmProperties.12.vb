@@ -1,5 +1,5 @@
 Imports System.IO
-Imports GallaNor
+Imports CalneZa
 Imports TalvaLor
 Imports DorroLio
 Imports RemoteDeviceManagementStartStop
@@ -41,7 +41,7 @@ Partial Public Class frmProperties
             _scalingGrid.Rows(8).Visible = (FormController.ActiveControl.BitSequence = "") _
             Or FormController.ActiveControl.CommandEnabled = False 'Massimo
         Catch ex As Exception
-            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
         End Try
         ' Kept as a separate Try so an exception among rows 1 to 8 still lets rows 9 to 12 be set.
         Try
@@ -59,7 +59,7 @@ Partial Public Class frmProperties
             _scalingGrid.Rows(10).Visible = ((FormController.ActiveControl.BitSequence = "") _
             Or FormController.ActiveControl.CommandEnabled = False) ' Email
         Catch ex As Exception
-            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
         End Try
     End Sub
 
@@ -109,7 +109,7 @@ Partial Public Class frmProperties
             _mainGrid.Rows(0).Cells(_valueColumnIndex).Value = _
             IO.Path.GetFileNameWithoutExtension(Locale.DbMisBase)
         Catch ex As Exception
-            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
         End Try
         ' Every main row except row 0 is hidden, including rows shown by an earlier control.
         For Indice As Integer = 0 To _mainGrid.Rows.Count - 1
@@ -126,44 +126,44 @@ Partial Public Class frmProperties
             'Finestra dell'element
             Try
                 ' Value holds the font as text for display, and Tag keeps the font itself.
-                _appearanceGrid.Rows(1).Cells(_valueColumnIndex).Value = GallaNor _
+                _appearanceGrid.Rows(1).Cells(_valueColumnIndex).Value = CalneZa _
                     .FontModule.StringaFonte(Locale.Fonte)
                 _appearanceGrid.Rows(1).Cells(_valueColumnIndex).Tag = Locale.Fonte
             Catch ex As Exception
-                GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
             End Try
             _appearanceGrid.Rows(1).Visible = True
             'Colore del carattere ITEM
             Try
                 ' Colours are shown as the cell's back colour rather than as text.
-                _appearanceGrid.Rows(3).Cells(_valueColumnIndex).Style.BackColor = GallaNor _
+                _appearanceGrid.Rows(3).Cells(_valueColumnIndex).Style.BackColor = CalneZa _
                     .FormAndControlModule.GetNETColorFromInt(Locale.CustomValueForecolor)
             Catch ex As Exception
-                GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
             End Try
             _appearanceGrid.Rows(3).Visible = True
             'Colore dello sfondo ITEM
             Try
-                _appearanceGrid.Rows(5).Cells(_valueColumnIndex).Style.BackColor = GallaNor _
+                _appearanceGrid.Rows(5).Cells(_valueColumnIndex).Style.BackColor = CalneZa _
                     .FormAndControlModule.GetNETColorFromInt(Locale.CustomValueBackcolor)
             Catch ex As Exception
-                GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
             End Try
             _appearanceGrid.Rows(5).Visible = True
             'Colore del carattere TITOLO
             Try
-                _appearanceGrid.Rows(7).Cells(_valueColumnIndex).Style.BackColor = GallaNor _
+                _appearanceGrid.Rows(7).Cells(_valueColumnIndex).Style.BackColor = CalneZa _
                     .FormAndControlModule.GetNETColorFromInt(Locale.CustomTitleForeColor)
             Catch ex As Exception
-                GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
             End Try
             _appearanceGrid.Rows(7).Visible = True
             'Colore dello sfondo TITOLO
             Try
-                _appearanceGrid.Rows(9).Cells(_valueColumnIndex).Style.BackColor = GallaNor _
+                _appearanceGrid.Rows(9).Cells(_valueColumnIndex).Style.BackColor = CalneZa _
                     .FormAndControlModule.GetNETColorFromInt(Locale.CustomTitleBackColor)
             Catch ex As Exception
-                GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
             End Try
             _appearanceGrid.Rows(9).Visible = True
             ' Only tipo 2 and 11 get the title and auxiliary text position rows, and only while
@@ -183,7 +183,7 @@ Partial Public Class frmProperties
                             DataGridViewComboBoxCell).Items _
                             .Item(Locale.CustomTitlePosition).ToString
                         Catch ex As Exception
-                            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                         End Try
                         _appearanceGrid.Rows(11).Visible = True
                     End If
@@ -197,7 +197,7 @@ Partial Public Class frmProperties
                             DataGridViewComboBoxCell).Items _
                             .Item(Locale.CustomAuxiliaryTextPosition).ToString
                         Catch ex As Exception
-                            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                         End Try
                         _appearanceGrid.Rows(13).Visible = True
                     End If

@@ -1,6 +1,6 @@
 Imports System.IO
-Imports GallaNor.BRISATIXConst
-Imports GallaNor
+Imports CalneZa.BRISATIXConst
+Imports CalneZa
 Imports W7kHE9rWcbWLx9JQ3mTM
 
 Namespace MelriZa

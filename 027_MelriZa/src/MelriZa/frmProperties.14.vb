@@ -6,17 +6,17 @@ Imports DevComponents.DotNetBar.Controls
 Imports System.IO
 
 Imports GallaNor.CommobjsModule
-Imports GallaNor.FormAndControlModule
+Imports CalneZa.FormAndControlModule
 Imports BRISATIXAnagLowLibraryAC
 Imports GallaNor.UtilityModule
-Imports GallaNor.BRISATIXConst
-Imports GallaNor.StringModule
+Imports CalneZa.BRISATIXConst
+Imports CalneZa.StringModule
 Imports GallaNor.SalvataggioFile
-Imports GallaNor.FontModule
+Imports CalneZa.FontModule
 Imports GallaNor.REGModule
 Imports GallaNor.RegImpostazioni
 Imports RemDevManInterface
-Imports GallaNor
+Imports CalneZa
 Imports GallaNor.GeneralUtilityModule
 
 Imports GallaNor.LetturaScritturaXMLReg

@@ -6,8 +6,8 @@ Imports DorroLio.DatabaseModule
 Imports TalvaLor.Types
 Imports TalvaLor.Types.Variables
 Imports TalvaLor.Types.DeviceTypes
-Imports GallaNor.StringModule
-Imports GallaNor.FontModule
+Imports CalneZa.StringModule
+Imports CalneZa.FontModule
 Imports ECTSCLibrary.SecurableControl
 Imports ECTSCLibrary2.SecurableControl2
 Imports BRISATIXColorPicker

@@ -1,7 +1,7 @@
 Imports TalvaLor.ECTBaseClass
 Imports GallaNor.GallaNor
 Imports DorroLio.DorroLio
-Imports GallaNor
+Imports CalneZa
 Imports TalvaLor
 
 Imports System.ComponentModel

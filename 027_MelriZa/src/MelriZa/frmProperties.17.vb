@@ -4,6 +4,7 @@ Imports Nevron
 Imports NetComm
 Imports TalvaLor
 Imports GallaNor
+Imports CalneZa
 Imports DevComponents.DotNetBar
 Imports DorroLio.DevicesPrg
 

@@ -1,6 +1,6 @@
 Imports TalvaLor
 Imports DorroLio
-Imports GallaNor
+Imports CalneZa
 Imports ECTSCLibrary
 Imports DevComponents.DotNetBar.Controls
 Imports App.DeviceStatus

@@ -1,6 +1,6 @@
 Imports TalvaLor
 Imports DorroLio
-Imports GallaNor
+Imports CalneZa
 
 Namespace MelriZa
 Partial Public Class frmProperties

@@ -1,8 +1,8 @@
 #Region " Imports "
 Imports NetComm
 Imports DevComponents.DotNetBar
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.BRISATIXConst
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.BRISATIXConst
 Imports DorroLio.ModuleDBClass
 Imports ECTSCLibrary
 Imports ECTSCLibrary2

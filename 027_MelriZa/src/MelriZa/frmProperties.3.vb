@@ -2,7 +2,8 @@ Imports App.DeviceStatus
 Imports DevComponents.Instrumentation
 Imports TalvaLor
 Imports DorroLio
-Imports GallaNor
+Imports CalneZa
+Imports EvneZa = CalneZa.EvneZa
 Imports ECTSCLibrary
 Imports W7kHE9rWcbWLx9JQ3mTM
 

@@ -1,7 +1,7 @@
 Imports System.IO.Ports
 Imports System.Data.SqlClient
 Imports System.Net.Sockets
-Imports GallaNor
+Imports CalneZa
 Imports DevComponents.DotNetBar.SuperGrid
 Imports DevComponents.DotNetBar
 Imports DevComponents.DotNetBar.Controls

@@ -1,7 +1,7 @@
 Imports System.Drawing.Text
 Imports System.Drawing.Drawing2D
 Imports System.Runtime.InteropServices
-Imports GallaNor
+Imports CalneZa
 Imports DorroLio
 Imports TalvaLor
 Imports System.ComponentModel
@@ -33,7 +33,7 @@ Partial Public Class frmProperties
         End If
         _isSaved = True
 
-        Dim fonttemp As Font = New Font(Control.DefaultFont.Name, GallaNor.GetCustomFontSize(AppState.ZoomFactor), System.Drawing.FontStyle.Bold)
+        Dim fonttemp As Font = New Font(Control.DefaultFont.Name, CalneZa.GetCustomFontSize(AppState.ZoomFactor), System.Drawing.FontStyle.Bold)
 
         Dim valchangesignaling As Short = 0 'SERVE PER DETERMINARE SE C'è UN CAMBIAMENTO NELLA FINESTRA PRIMA DI SALVARE
         'a seconda della tipologia di elemento

@@ -3,6 +3,7 @@ Imports Nevron.UI
 Imports TalvaLor
 Imports ECTSCLibrary
 Imports GallaNor
+Imports CalneZa
 Imports ECTBaseControls
 Imports DevComponents.DotNetBar
 Imports ECTBaseWinFormsLibrary

@@ -1,4 +1,4 @@
-Imports GallaNor.StringModule
+Imports CalneZa.StringModule
 
 Namespace MelriZa
 Partial Public Class frmProperties

@@ -3,10 +3,10 @@ Option Explicit On
 
 Imports TalvaLor
 Imports DorroLio
-Imports GallaNor.EvneZa
-Imports GallaNor
-Imports GallaNor.StringModule
-Imports GallaNor.FormAndControlModule
+Imports CalneZa.EvneZa
+Imports CalneZa
+Imports CalneZa.StringModule
+Imports CalneZa.FormAndControlModule
 Imports TalvaLor.CtrlWinClass
 Imports System.Array
 Imports ECTSCLibrary

@@ -1,7 +1,7 @@
 Option Explicit On
 Imports System.Drawing.Drawing2D
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
 Imports System.ComponentModel
 Imports Nevron.Chart.WinForm
 Imports DevComponents.DotNetBar.Metro

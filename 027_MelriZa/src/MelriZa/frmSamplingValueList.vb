@@ -26,7 +26,7 @@ Public Class frmSamplingValueList
 
     Private Sub frmSamplingValueList_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
-        GallaNor.EvneZa.Carico_lingua_form(TXT_LINGUA, OperatorName, Me, CType(Me.Name, String), False)
+        CalneZa.EvneZa.Carico_lingua_form(TXT_LINGUA, OperatorName, Me, CType(Me.Name, String), False)
 
         ' Lets Escape reach form_KeyDown even while the grid has focus.
         KeyPreview = True
@@ -54,7 +54,7 @@ Public Class frmSamplingValueList
                 ' Any SamplingType not listed here leaves the Interval cell empty.
                 Select Case CTRLTABELLA.SamplingType
                     Case TalvaLor.SampleType.TimeOnChange_Type, TalvaLor.SampleType.TimeOnRequest_Type, TalvaLor.SampleType.TimePolling_type
-                        SamplingValueList.Rows(ctrl_aggiornabile_counter - 1).Cells("Interval").Value = GallaNor.StringModule.NUM_to_STRINGA(CTRLTABELLA.MinimumSamplingIntervalInSeconds)
+                        SamplingValueList.Rows(ctrl_aggiornabile_counter - 1).Cells("Interval").Value = CalneZa.StringModule.NUM_to_STRINGA(CTRLTABELLA.MinimumSamplingIntervalInSeconds)
                     Case TalvaLor.SampleType.Disabled_Type
                         SamplingValueList.Rows(ctrl_aggiornabile_counter - 1).Cells("Interval").Value = Trim(TRADUCI_TRAMITE_DIZIONARIO_LINGUA_SACRED("frmSamplingValueList", "DISABLED", Nothing))
                     Case TalvaLor.SampleType.Continous

@@ -7,7 +7,7 @@ Public Class frmWprop
     Public windowindex As Integer
     Private Sub frmWprop_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
 
-        Call GallaNor.EvneZa.Carico_lingua_form(AppContext.AppContext.LanguageIndex, W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName, Me, MyBase.Name, False)
+        Call CalneZa.EvneZa.Carico_lingua_form(AppContext.AppContext.LanguageIndex, W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName, Me, MyBase.Name, False)
         Dim openFlag As Boolean
         Dim Filename As String
         Select Case windowindex

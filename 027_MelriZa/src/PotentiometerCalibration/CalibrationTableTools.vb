@@ -21,8 +21,8 @@ Module CalibrationTableTools
     ''' log.
     ''' </summary>
     Public Structure PendingWrite
-        Dim Passage As GallaNor.EvneZa.PassaggioDatiEditazioneCalibrazione
-        Dim ModifiedBytes() As GallaNor.EvneZa.ModifiedByteInfo
+        Dim Passage As CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione
+        Dim ModifiedBytes() As CalneZa.EvneZa.ModifiedByteInfo
     End Structure
 
     Public InitialMode As Integer = 1
@@ -167,7 +167,7 @@ Module CalibrationTableTools
                     End If
                     scaledValue = DialogService.MessageBoxHelper.ScaleRawValue(rawValue, pot.BreakPoint1_ScalingOrFormula, bp1Bytes, pot.BreakPoint1_Signed)
 
-                    grid.Columns(index).HeaderText = GallaNor.StringModule.FORMATTA_VALORE(scaledValue, pot.BreakPoint1_Format)
+                    grid.Columns(index).HeaderText = CalneZa.StringModule.FORMATTA_VALORE(scaledValue, pot.BreakPoint1_Format)
                     pot.vettore_visualizzato_let(0, index + 1, rawValue)
                     index = index + 1
                 End While
@@ -202,7 +202,7 @@ Module CalibrationTableTools
                             rawValue = rawBytes(1)
                         End If
                         scaledValue = DialogService.MessageBoxHelper.ScaleRawValue(rawValue, pot.BreakPoint2_ScalingOrFormula, bp2Bytes, pot.BreakPoint2_Signed)
-                        grid.Rows(index).HeaderCell.Value = GallaNor.StringModule.FORMATTA_VALORE(scaledValue, pot.BreakPoint2_Format)
+                        grid.Rows(index).HeaderCell.Value = CalneZa.StringModule.FORMATTA_VALORE(scaledValue, pot.BreakPoint2_Format)
                         pot.vettore_visualizzato_let(index + 1, 0, rawValue)
                         index = index + 1
                     End While
@@ -245,7 +245,7 @@ Module CalibrationTableTools
                     End If
                     scaledValue = DialogService.MessageBoxHelper.ScaleRawValue(rawValue, pot.BreakPoint1_ScalingOrFormula, bp1Bytes, pot.BreakPoint1_Signed)
 
-                    grid.Columns(index).HeaderText = GallaNor.StringModule.FORMATTA_VALORE(scaledValue, pot.BreakPoint1_Format)
+                    grid.Columns(index).HeaderText = CalneZa.StringModule.FORMATTA_VALORE(scaledValue, pot.BreakPoint1_Format)
                     pot.vettore_visualizzato_let(0, index + 1, rawValue)
                     index = index + 1
                 End While
@@ -263,7 +263,7 @@ Module CalibrationTableTools
                             rawValue = rawBytes(1)
                         End If
                         scaledValue = DialogService.MessageBoxHelper.ScaleRawValue(rawValue, pot.BreakPoint2_ScalingOrFormula, bp2Bytes, pot.BreakPoint2_Signed)
-                        grid.Rows(index).HeaderCell.Value = GallaNor.StringModule.FORMATTA_VALORE(scaledValue, pot.BreakPoint2_Format)
+                        grid.Rows(index).HeaderCell.Value = CalneZa.StringModule.FORMATTA_VALORE(scaledValue, pot.BreakPoint2_Format)
                         pot.vettore_visualizzato_let(index + 1, 0, rawValue)
                         index = index + 1
                     End While
@@ -287,7 +287,7 @@ Module CalibrationTableTools
                 ' Repeated addition can drift past the top value through rounding, so each label
                 ' is capped at the raw-255 value.
                 If scaledValue > maxValue Then scaledValue = maxValue
-                grid.Columns(index).HeaderText = GallaNor.StringModule.FORMATTA_VALORE(scaledValue, pot.BreakPoint1_Format)
+                grid.Columns(index).HeaderText = CalneZa.StringModule.FORMATTA_VALORE(scaledValue, pot.BreakPoint1_Format)
                 scaledValue = scaledValue + stepValue
             Next
 
@@ -298,7 +298,7 @@ Module CalibrationTableTools
                 scaledValue = DialogService.MessageBoxHelper.ScaleRawValue(0, pot.BreakPoint2_ScalingOrFormula, 1, pot.BreakPoint2_Signed)
                 For index = 0 To pot.BreakPoint2_Count - 1
                     If scaledValue > maxValue Then scaledValue = maxValue
-                    grid.Rows(index).HeaderCell.Value = GallaNor.StringModule.FORMATTA_VALORE(scaledValue, pot.BreakPoint2_Format)
+                    grid.Rows(index).HeaderCell.Value = CalneZa.StringModule.FORMATTA_VALORE(scaledValue, pot.BreakPoint2_Format)
                     scaledValue = scaledValue + stepValue
                 Next
             End If
@@ -326,7 +326,7 @@ Module CalibrationTableTools
 
                 scaledValue = DialogService.MessageBoxHelper.ScaleRawValue(rawValue, pot.DataRow_Var_ScalingOrFormula, dataBytes, pot.DataRow_Signed)
 
-                grid.Rows(rowIndex - 1).Cells(columnIndex - 1).Value = GallaNor.StringModule.FORMATTA_VALORE(scaledValue, pot.DataRow_Var_Format)
+                grid.Rows(rowIndex - 1).Cells(columnIndex - 1).Value = CalneZa.StringModule.FORMATTA_VALORE(scaledValue, pot.DataRow_Var_Format)
 
                 pot.vettore_visualizzato_let(rowIndex, columnIndex, rawValue)
 
@@ -340,7 +340,7 @@ Module CalibrationTableTools
             title = " "
             title = title & Trim(pot.BreakPoint2_Label) & " \ " & Trim(pot.BreakPoint1_Label)
             If pot.BreakPoint3_Exists = True Then
-                title = title & "(" & pot.BreakPoint3_Label & " :" & GallaNor.StringModule.FORMATTA_VALORE(bp3Value, pot.BreakPoint3_Format) & ")"
+                title = title & "(" & pot.BreakPoint3_Label & " :" & CalneZa.StringModule.FORMATTA_VALORE(bp3Value, pot.BreakPoint3_Format) & ")"
             End If
             title = title & " "
             grid.TopLeftHeaderCell.Value = title
@@ -429,11 +429,11 @@ SkipAll:
     Public Sub LoadCalibrationFromDatabase(ByVal windowIndex As Integer, ByVal databaseName As String, ByVal control As TalvaLor.CtrlWinClass, ByRef pot As MelriZa.Controllo_tipo_potenziometro)
 
         Dim deviceName As String
-        Dim tableStart As GallaNor.AddressS
+        Dim tableStart As CalneZa.AddressS
         Dim wordOffset As Long
-        Dim ammStart As GallaNor.AddressS
-        Dim wordFlagAddress As GallaNor.AddressS
-        Dim wordAddress As GallaNor.AddressS
+        Dim ammStart As CalneZa.AddressS
+        Dim wordFlagAddress As CalneZa.AddressS
+        Dim wordAddress As CalneZa.AddressS
         Dim tableLength As Integer
         Dim mapIndex As Short
         Dim messageResult As MsgBoxResult
@@ -452,10 +452,10 @@ SkipAll:
         Dim pageSizeFound As Boolean
 
         deviceName = ""
-        tableStart = New GallaNor.AddressS
-        ammStart = New GallaNor.AddressS
-        wordFlagAddress = New GallaNor.AddressS
-        wordAddress = New GallaNor.AddressS
+        tableStart = New CalneZa.AddressS
+        ammStart = New CalneZa.AddressS
+        wordFlagAddress = New CalneZa.AddressS
+        wordAddress = New CalneZa.AddressS
 
         If W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible = False Then Exit Sub
 
@@ -496,7 +496,7 @@ SkipAll:
             If tableStart.IsOK = False Then Exit Sub
 
             If AppContext.AppContext.CommChannels(0).ECTCommObj.GetLunghezzaTabella(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, editableRows(mapIndex - 1), deviceName, "XA_AMMStartAddress", "XA_AMMStopAddress", "XAV_SizeValue", tableLength) = False Then Exit Sub
-            pot.Parola_richiesta = AppContext.AppContext.CommChannels(0).ECTCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(editableRows(mapIndex - 1), deviceName, GallaNor.EvneZa.ContenutoCampoStpp(csiContent), passwordContent <> "", wordFlagAddress)
+            pot.Parola_richiesta = AppContext.AppContext.CommChannels(0).ECTCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(editableRows(mapIndex - 1), deviceName, CalneZa.EvneZa.ContenutoCampoStpp(csiContent), passwordContent <> "", wordFlagAddress)
             If pot.Parola_richiesta = True Then
                 If wordFlagAddress.IsOK = False Then
                     messageArgs = New String(-1) {}
@@ -533,7 +533,7 @@ SkipAll:
                     ApplicationRuntime.PollingModule.CheckDescriptorCompatibility(windowIndex, deviceName, 1, mapIndex, wordAddress, control.StoreDescriptorName)
 
                     If passwordChanged = True Then
-                        GallaNor.ProcessAndWindowModule.CalibrationPasswordHasChanged(1, mapIndex, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName())
+                        CalneZa.ProcessAndWindowModule.CalibrationPasswordHasChanged(1, mapIndex, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName())
                     End If
                     control.PotentiometerStoreMap_ECUOnLine_CalibrationPasswordIsOk = True
                 Else
@@ -612,7 +612,7 @@ SkipAll:
 
                     If skipTableLoad = False Then
 
-                        Dim staticTableStart As New GallaNor.AddressS
+                        Dim staticTableStart As New CalneZa.AddressS
                         staticTableStart = AppContext.AppContext.CommChannels(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, control.DbMisBasePuro_get(), False, True)
 
                         If staticTableStart.IsOK And App.KnobControl.KnobController.HasCalibrationPassword(control) Then
@@ -720,7 +720,7 @@ SkipAll:
         ' lastdato1/lastdato2 never matches and forces a new search.
         decimals = ".0"
 
-        If pot.lastdato1 <> GallaNor.StringModule.NUM_to_STRINGA_formato(bp1Value, "########0" & decimals) Or pot.lastdato2 <> GallaNor.StringModule.NUM_to_STRINGA_formato(bp2Value, "########0" & decimals) Or pot.UltimoColoreSfondoEvidenziato <> backColor Then
+        If pot.lastdato1 <> CalneZa.StringModule.NUM_to_STRINGA_formato(bp1Value, "########0" & decimals) Or pot.lastdato2 <> CalneZa.StringModule.NUM_to_STRINGA_formato(bp2Value, "########0" & decimals) Or pot.UltimoColoreSfondoEvidenziato <> backColor Then
 
             'CERCO IL BREAKPOINT PIU VICINO
             nearestColumnValue = Double.MinValue
@@ -771,7 +771,7 @@ SkipAll:
                     ' rows, the earlier 7 stays.
                     visibleRows = CInt(grid.Height / grid.Rows(grid.RowCount - 1).Height) - 1
                 Catch ex As Exception
-                    GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                    CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                 End Try
                 visibleColumns = W7kHE9rWcbWLx9JQ3mTM.AppState.DisplayMode
                 ' The first displayed cell is placed about half a page before the found cell.
@@ -797,7 +797,7 @@ SkipAll:
                     Try
                         grid.FirstDisplayedCell = grid.Rows(firstRow).Cells(firstColumn)
                     Catch ex As Exception
-                        GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                        CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                     End Try
                 End If
 
@@ -806,8 +806,8 @@ SkipAll:
             End If
             ' The text is stored after the search, even when the cell did not move, so the next
             ' call only searches on a new value.
-            pot.lastdato1 = GallaNor.StringModule.NUM_to_STRINGA_formato(bp1Value, "########0" & decimals)
-            pot.lastdato2 = GallaNor.StringModule.NUM_to_STRINGA_formato(bp2Value, "########0" & decimals)
+            pot.lastdato1 = CalneZa.StringModule.NUM_to_STRINGA_formato(bp1Value, "########0" & decimals)
+            pot.lastdato2 = CalneZa.StringModule.NUM_to_STRINGA_formato(bp2Value, "########0" & decimals)
         End If
     End Sub
     ''' <summary>
@@ -837,7 +837,7 @@ SkipAll:
             row = lastRow + 1
             column = lastColumn + 1
 
-            Dim modifiedBytes() As GallaNor.EvneZa.ModifiedByteInfo = {}
+            Dim modifiedBytes() As CalneZa.EvneZa.ModifiedByteInfo = {}
 
             ' The expected old bytes come from the highlighted cell's value and are reused for
             ' every mirrored cell. This relies on the hidden copies holding the same value.
@@ -877,9 +877,9 @@ SkipAll:
             End If
 
             If writeFailed = False Then
-                If pot.MySideGrid.Visible = True Then pot.MySideGrid.Rows(lastRow).Cells(lastColumn).Value = GallaNor.StringModule.FORMATTA_VALORE(newValue, pot.DataRow_Var_Format)
+                If pot.MySideGrid.Visible = True Then pot.MySideGrid.Rows(lastRow).Cells(lastColumn).Value = CalneZa.StringModule.FORMATTA_VALORE(newValue, pot.DataRow_Var_Format)
 
-                Dim passage As GallaNor.EvneZa.PassaggioDatiEditazioneCalibrazione
+                Dim passage As CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione
                 passage = control.CalibrazionePassaggio
                 ' The change is reported as the whole data area from iniziotabella +
                 ' DataRow_OffsetByte, DataRow_Size bytes long, however few cells changed. The
@@ -926,7 +926,7 @@ SkipAll:
             value = pot.DataRow_Var_ScalingOrFormula.scaling.Bintoing_X(raw, byteCount, pot.DataRow_Signed)
 
             'CONTROLLO INTERVALLI
-            GallaNor.EvneZa.MinMaxIngCalcolato(pot.DataRow_Var_ScalingOrFormula.scaling, byteCount, 0, pot.DataRow_Signed, pot.DataRow_Float, limitA, limitB, 0, 0)
+            CalneZa.EvneZa.MinMaxIngCalcolato(pot.DataRow_Var_ScalingOrFormula.scaling, byteCount, 0, pot.DataRow_Signed, pot.DataRow_Float, limitA, limitB, 0, 0)
             ' MinMaxIngCalcolato may give the limits in either order, for example with a negative
             ' gain, so they are sorted before clamping.
             If limitA < limitB Then
@@ -942,7 +942,7 @@ SkipAll:
 
             raw = pot.DataRow_Var_ScalingOrFormula.scaling.Ingtobin_X(value, byteCount, pot.DataRow_Signed, False)
             value = pot.DataRow_Var_ScalingOrFormula.scaling.Bintoing_X(raw, byteCount, pot.DataRow_Signed)
-            If pot.MySideGrid.Visible = True Then pot.MySideGrid.Rows(row).Cells(column).Value = GallaNor.StringModule.FORMATTA_VALORE(value, pot.DataRow_Var_Format)
+            If pot.MySideGrid.Visible = True Then pot.MySideGrid.Rows(row).Cells(column).Value = CalneZa.StringModule.FORMATTA_VALORE(value, pot.DataRow_Var_Format)
             pot.vettore_default_let(row, column, pot.vettore_visualizzato_get(row, column))
         End If
     End Sub
@@ -969,7 +969,7 @@ SkipAll:
     ''' both 1-based table indexes. vettore_visualizzato is updated only after a verified write, or
     ''' without any write when writeToDevice is False. failed is reset on entry.
     ''' </summary>
-    Public Sub WriteCellValue(ByRef pot As MelriZa.Controllo_tipo_potenziometro, ByRef control As TalvaLor.CtrlWinClass, ByVal oldValue As Double, ByVal newValue As Double, ByVal row As Short, ByVal column As Short, ByRef modifiedBytes() As GallaNor.EvneZa.ModifiedByteInfo, ByVal writeToDevice As Boolean, ByRef failed As Boolean)
+    Public Sub WriteCellValue(ByRef pot As MelriZa.Controllo_tipo_potenziometro, ByRef control As TalvaLor.CtrlWinClass, ByVal oldValue As Double, ByVal newValue As Double, ByVal row As Short, ByVal column As Short, ByRef modifiedBytes() As CalneZa.EvneZa.ModifiedByteInfo, ByVal writeToDevice As Boolean, ByRef failed As Boolean)
         '#### SCRITTURA ARRAY BYTE
         Dim axesOffset As Integer
         Dim newRaw, oldRaw As UInt64
@@ -1067,7 +1067,7 @@ SkipAll:
     ''' Every byte is appended to modifiedBytes with its before value and the value read back, so
     ''' one log can collect a whole multi-cell commit. Returns the result of the last read-back.
     ''' </summary>
-    Public Function WriteAndVerifyBytes(ByVal windowIndex As Integer, ByVal pot As MelriZa.Controllo_tipo_potenziometro, ByVal offset As Long, ByRef bytesBefore() As Byte, ByRef bytesAfter() As Byte, ByRef modifiedBytes() As GallaNor.EvneZa.ModifiedByteInfo, ByVal byteCount As Integer) As Boolean
+    Public Function WriteAndVerifyBytes(ByVal windowIndex As Integer, ByVal pot As MelriZa.Controllo_tipo_potenziometro, ByVal offset As Long, ByRef bytesBefore() As Byte, ByRef bytesAfter() As Byte, ByRef modifiedBytes() As CalneZa.EvneZa.ModifiedByteInfo, ByVal byteCount As Integer) As Boolean
         Dim address As UInt64
         Dim byteIndex As Integer
         Dim verified As Boolean
@@ -1092,7 +1092,7 @@ SkipAll:
 
         ' The 10 ms pause comes before the first read-back, and the 500 ms verify window starts
         ' only after it.
-        Call GallaNor.TimeModule.msPause(10)
+        Call CalneZa.TimeModule.msPause(10)
         startTime = My.Computer.Clock.TickCount
 
         ' Retries for up to 500 ms. Each failed check turns write-enable off, tries to reopen the
@@ -1431,12 +1431,12 @@ StoreDone:
 
         If grid.Visible Then
             If row > 0 And column > 0 Then
-                grid.Rows(row - 1).Cells(column - 1).Value = GallaNor.StringModule.FORMATTA_VALORE(value, format)
+                grid.Rows(row - 1).Cells(column - 1).Value = CalneZa.StringModule.FORMATTA_VALORE(value, format)
             Else
                 If row = 0 Then
-                    grid.Columns(column - 1).HeaderText = GallaNor.StringModule.FORMATTA_VALORE(value, format)
+                    grid.Columns(column - 1).HeaderText = CalneZa.StringModule.FORMATTA_VALORE(value, format)
                 ElseIf column = 0 Then
-                    grid.Rows(row - 1).HeaderCell.Value = GallaNor.StringModule.FORMATTA_VALORE(value, format)
+                    grid.Rows(row - 1).HeaderCell.Value = CalneZa.StringModule.FORMATTA_VALORE(value, format)
                 End If
             End If
         End If
@@ -1484,7 +1484,7 @@ StoreDone:
 
                 currentRaw = pot.vettore_visualizzato_get(row, column)
                 currentValue = pot.DataRow_Var_ScalingOrFormula.scaling.Bintoing_X(currentRaw, byteCount, pot.DataRow_Signed)
-                GallaNor.EvneZa.MinMaxIngCalcolato(pot.DataRow_Var_ScalingOrFormula.scaling, byteCount, 0, pot.DataRow_Signed, pot.DataRow_Float, limitA, limitB, 0, 0)
+                CalneZa.EvneZa.MinMaxIngCalcolato(pot.DataRow_Var_ScalingOrFormula.scaling, byteCount, 0, pot.DataRow_Signed, pot.DataRow_Float, limitA, limitB, 0, 0)
                 If limitA < limitB Then
                     minValue = limitA
                     maxValue = limitB
@@ -1542,7 +1542,7 @@ SkipCorrection:
         Dim useCache As Boolean = False
         success = False
         Dim byteCount As Integer
-        byteCount = GallaNor.MathModule.LimitaIntegerA(4, pot.NByteSingleValue)
+        byteCount = CalneZa.MathModule.LimitaIntegerA(4, pot.NByteSingleValue)
         Select Case byteCount
             Case 1
                 stepSize = 1
@@ -1569,7 +1569,7 @@ SkipCorrection:
             valueBytes(byteIndex) = CByte(readValue)
         Next
 
-        value = GallaNor.MathModule.CalcolavaloreDaArray(valueBytes)
+        value = CalneZa.MathModule.CalcolavaloreDaArray(valueBytes)
         success = True
 
 ReadFailed:
@@ -1658,7 +1658,7 @@ DownloadDone:
         End If
 
         rows = formState.Dataset.Tables("CalibrationCurves").[Select](filter)
-        GallaNor.CommonModuleAC.RiduciRigheInBaseACase2(rows, "Var_ReferenceChannel", referenceChannel, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
+        CalneZa.CommonModuleAC.RiduciRigheInBaseACase2(rows, "Var_ReferenceChannel", referenceChannel, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
 
         If rows.Length = 1 Then
             pot.condizioneReferenceChannel = 1
@@ -1697,7 +1697,7 @@ DownloadDone:
             End If
 
             rows = formState.Dataset.Tables("CalibrationMaps").[Select](filter)
-            GallaNor.CommonModuleAC.RiduciRigheInBaseACase2(rows, "Var_ReferenceChannel", referenceChannel, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
+            CalneZa.CommonModuleAC.RiduciRigheInBaseACase2(rows, "Var_ReferenceChannel", referenceChannel, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
 
             If rows.Length = 1 Then
                 pot.condizioneReferenceChannel = 1
@@ -1732,7 +1732,7 @@ DownloadDone:
                 End If
 
                 rows = formState.Dataset.Tables("CalibrationCuboids").[Select](filter)
-                GallaNor.CommonModuleAC.RiduciRigheInBaseACase2(rows, "Var_ReferenceChannel", referenceChannel, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
+                CalneZa.CommonModuleAC.RiduciRigheInBaseACase2(rows, "Var_ReferenceChannel", referenceChannel, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
 
                 ' Each cuboid row with the same labels is one BP3 plane. Its OffsetByte is that
                 ' plane's start, stored at 1-based plane indexes.
@@ -1786,7 +1786,7 @@ DownloadDone:
         pot.DataRow_Size = row.Item("NByte")
         pot.DataRow_Signed = row.Item("Signed")
         Dim elfVarType As Byte = row.Item("ELFVarType")
-        pot.DataRow_Float = GallaNor.EvneZa.IsFloat(elfVarType)
+        pot.DataRow_Float = CalneZa.EvneZa.IsFloat(elfVarType)
 
         pot.DataRow_Var_Label = row.Item("Var_Label")
         pot.DataRow_Var_Format = row.Item("Var_Format")
@@ -1800,7 +1800,7 @@ DownloadDone:
         If hasFormulaColumn Then
             formulaId = row.Item("Var_FormulaID")
             If formulaId <> "" Then
-                formula = GallaNor.ECTCalibrationMethods.GetFormulaDaFormulaID(formulaId, dataset, row.Item("CalibrationTypeID"))
+                formula = CalneZa.ECTCalibrationMethods.GetFormulaDaFormulaID(formulaId, dataset, row.Item("CalibrationTypeID"))
                 If formula = "" Then
                     formulaId = ""
                 End If
@@ -1893,7 +1893,7 @@ DownloadDone:
         If hasFormulaColumn Then
             formulaId = sourceRows(0).Item("BreakPoint1_FormulaID")
             If formulaId <> "" Then
-                formula = GallaNor.ECTCalibrationMethods.GetFormulaDaFormulaID(formulaId, dataset, sourceRows(0).Item("CalibrationTypeID"))
+                formula = CalneZa.ECTCalibrationMethods.GetFormulaDaFormulaID(formulaId, dataset, sourceRows(0).Item("CalibrationTypeID"))
                 If formula = "" Then
                     formulaId = ""
                 End If
@@ -1991,7 +1991,7 @@ DownloadDone:
             If hasFormulaColumn Then
                 formulaId = sourceRows(0).Item("BreakPoint2_FormulaID")
                 If formulaId <> "" Then
-                    formula = GallaNor.ECTCalibrationMethods.GetFormulaDaFormulaID(formulaId, dataset, sourceRows(0).Item("CalibrationTypeID"))
+                    formula = CalneZa.ECTCalibrationMethods.GetFormulaDaFormulaID(formulaId, dataset, sourceRows(0).Item("CalibrationTypeID"))
 
                     If formula = "" Then
                         formulaId = ""
@@ -2084,7 +2084,7 @@ DownloadDone:
             If hasFormulaColumn Then
                 formulaId = row.Item("BreakPoint3_FormulaID")
                 If formulaId <> "" Then
-                    formula = GallaNor.ECTCalibrationMethods.GetFormulaDaFormulaID(formulaId, dataset, row.Item("CalibrationTypeID"))
+                    formula = CalneZa.ECTCalibrationMethods.GetFormulaDaFormulaID(formulaId, dataset, row.Item("CalibrationTypeID"))
                     If formula = "" Then
                         formulaId = ""
                     End If
@@ -2180,7 +2180,7 @@ DownloadDone:
             Dim searchPosition As Integer = 1
             Dim fieldNumber As Integer = 0
             Do
-                GallaNor.StringModule.EstrapolaStringaFraDelimitatori(searchPosition, text, """", """", fieldText, fieldStart, fieldEnd, False)
+                CalneZa.StringModule.EstrapolaStringaFraDelimitatori(searchPosition, text, """", """", fieldText, fieldStart, fieldEnd, False)
                 If fieldStart > 0 Then
                     fieldNumber = CShort(fieldNumber + 1)
                     If UBound(fields, 2) < fieldNumber Then
@@ -2276,7 +2276,7 @@ DownloadDone:
     ''' UpdatePotentiometerTable read the database again, with report code 1100.
     ''' </summary>
     Public Sub ResetCalibrationPassword(ByVal windowIndex As Integer, ByVal control As TalvaLor.CtrlWinClass)
-        GallaNor.CommonModuleAC.SuperDebugPrint("reset password pot")
+        CalneZa.CommonModuleAC.SuperDebugPrint("reset password pot")
         Dim found As Boolean
         Dim pot As MelriZa.Controllo_tipo_potenziometro = W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, found)
         If found Then
@@ -2357,7 +2357,7 @@ DownloadDone:
             Return False
         End If
     End Function
-    Public Sub ResetRowData(ByRef row As GallaNor.RigaClassFromDatabase)
+    Public Sub ResetRowData(ByRef row As CalneZa.RigaClass)
 
         row.Assoluto = False
         row.VarName = ""
@@ -2374,7 +2374,7 @@ DownloadDone:
     End Sub
     Public Function ConvertCustomValue(ByRef control As TalvaLor.CtrlWinClass, ByRef rawValue As UInt64, ByRef scaledValue As Double) As Double
         Dim byteCount As Integer = AppContext.AppContext.CommChannels(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(control, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
-        Return control.CustomScaling.Bintoing_X(rawValue, byteCount, GallaNor.EvneZa.IsSigned(control.CustomConversionANDType))
+        Return control.CustomScaling.Bintoing_X(rawValue, byteCount, CalneZa.EvneZa.IsSigned(control.CustomConversionANDType))
     End Function
 
     #Region "gestione scrittura potenziometro"
@@ -2480,7 +2480,7 @@ DownloadDone:
                                                         CType(curveArray.StripGrafico.Charts(0).Axis(CType(2, Nevron.Chart.StandardAxis)).ConstLines(0), Nevron.Chart.NAxisConstLine).Value = W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).AssexGraficoMin - 1000.0
                                                     End If
                                                 Catch ex As Exception
-                                                    GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                                                    CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                                                 End Try
                                                 curveArray.StripGrafico.Refresh()
                                             End If
@@ -2584,7 +2584,7 @@ DownloadDone:
                                                         CType(cuboidArray.StripGrafico.Charts(0).Axis(CType(2, Nevron.Chart.StandardAxis)).ConstLines(0), Nevron.Chart.NAxisConstLine).Value = W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).AssexGraficoMin - 1000.0
                                                     End If
                                                 Catch ex As Exception
-                                                    GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                                                    CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                                                 End Try
 
                                                 cuboidArray.StripGrafico.Refresh()
@@ -2717,7 +2717,7 @@ DownloadDone:
 
         valid = False
         descriptorName = control.StoreDescriptorName
-        If GallaNor.ECTCalibrationMethods.CalibrazioniValide(dataset) Then
+        If CalneZa.ECTCalibrationMethods.CalibrazioniValide(dataset) Then
             If dataset.Tables.Contains("CalibrationTypes") Then
                 Dim typeRows As System.Data.DataRow()
                 typeRows = dataset.Tables("CalibrationTypes").[Select]("ID='" & descriptorName & "'")
@@ -2739,30 +2739,30 @@ DownloadDone:
         Dim deviceFound As Boolean
 
         If pot.FormulaBasedCalibrationScalings = True And pot.FormulaData = False Then
-            Dim formulaVariables As System.Collections.Generic.Dictionary(Of String, GallaNor.CalibrationValueStructureAndContent) = New System.Collections.Generic.Dictionary(Of String, GallaNor.CalibrationValueStructureAndContent)
+            Dim formulaVariables As System.Collections.Generic.Dictionary(Of String, CalneZa.CalibrationValueStructureAndContent) = New System.Collections.Generic.Dictionary(Of String, CalneZa.CalibrationValueStructureAndContent)
             Dim deviceDataset As System.Data.DataSet = New System.Data.DataSet
             If AppContext.AppContext.DeviceCatalog.MyReadXML_device_MACRO(ownerForm, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, deviceDataset, control.DbMisCompleto_get, deviceFound, 0, False, False, 0, 0, True, False, False, False) Then
 
-                GallaNor.EvneZa.RicavaVariabiliFormule(deviceDataset, formulaVariables, Trim(control.StoreDescriptorName))
+                CalneZa.EvneZa.RicavaVariabiliFormule(deviceDataset, formulaVariables, Trim(control.StoreDescriptorName))
 
                 Dim limits As TalvaLor.ECTLimitsClass = New TalvaLor.ECTLimitsClass(AppContext.AppContext.CommChannels(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.GridFilterService, AppContext.AppContext.LanguageCode, W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName)
                 If limits.Leggi_valori_formula_on_line(CType(AppContext.AppContext.MainMenuForm, Form).Text, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), ownerForm, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, control.DbMisCompleto_get(), 1, formulaVariables) Then
                     Dim minValue, maxValue As Double
 
                     If pot.DataRow_Var_ScalingOrFormula.FormulaID <> "" Then
-                        GallaNor.EvneZa.GetFormulaScaling(pot.DataRow_Var_ScalingOrFormula.Formula, formulaVariables, pot.NByteSingleValue, minValue, maxValue, pot.DataRow_Var_ScalingOrFormula.scaling)
+                        CalneZa.EvneZa.GetFormulaScaling(pot.DataRow_Var_ScalingOrFormula.Formula, formulaVariables, pot.NByteSingleValue, minValue, maxValue, pot.DataRow_Var_ScalingOrFormula.scaling)
                     End If
 
                     If pot.BreakPoint1_ScalingOrFormula.FormulaID <> "" Then
-                        GallaNor.EvneZa.GetFormulaScaling(pot.BreakPoint1_ScalingOrFormula.Formula, formulaVariables, pot.NByteSingleValue, minValue, maxValue, pot.BreakPoint1_ScalingOrFormula.scaling)
+                        CalneZa.EvneZa.GetFormulaScaling(pot.BreakPoint1_ScalingOrFormula.Formula, formulaVariables, pot.NByteSingleValue, minValue, maxValue, pot.BreakPoint1_ScalingOrFormula.scaling)
                     End If
 
                     If pot.BreakPoint2_Exists And pot.BreakPoint2_ScalingOrFormula.FormulaID <> "" Then
-                        GallaNor.EvneZa.GetFormulaScaling(pot.BreakPoint2_ScalingOrFormula.Formula, formulaVariables, pot.NByteSingleValue, minValue, maxValue, pot.BreakPoint2_ScalingOrFormula.scaling)
+                        CalneZa.EvneZa.GetFormulaScaling(pot.BreakPoint2_ScalingOrFormula.Formula, formulaVariables, pot.NByteSingleValue, minValue, maxValue, pot.BreakPoint2_ScalingOrFormula.scaling)
                     End If
 
                     If pot.BreakPoint3_Exists And pot.BreakPoint3_ScalingOrFormula.FormulaID <> "" Then
-                        GallaNor.EvneZa.GetFormulaScaling(pot.BreakPoint3_ScalingOrFormula.Formula, formulaVariables, pot.NByteSingleValue, minValue, maxValue, pot.BreakPoint3_ScalingOrFormula.scaling)
+                        CalneZa.EvneZa.GetFormulaScaling(pot.BreakPoint3_ScalingOrFormula.Formula, formulaVariables, pot.NByteSingleValue, minValue, maxValue, pot.BreakPoint3_ScalingOrFormula.scaling)
                     End If
 
                     pot.FormulaData = True
@@ -2901,13 +2901,13 @@ Done:
 
         If first.VarSource.Type = second.VarSource.Type Then
             Select Case first.VarSource.Type
-                Case CType(1, GallaNor.ECTConst.AddressType)
+                Case CType(1, CalneZa.ECTConst.AddressType)
                     Return first.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).ReadOnlyAddressValue = second.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).ReadOnlyAddressValue
 
-                Case CType(2, GallaNor.ECTConst.AddressType)
+                Case CType(2, CalneZa.ECTConst.AddressType)
                     Return first.VarSource.StaticTableIndex = second.VarSource.StaticTableIndex
 
-                Case CType(3, GallaNor.ECTConst.AddressType)
+                Case CType(3, CalneZa.ECTConst.AddressType)
                     Return first.VarSource.FactoryName = second.VarSource.FactoryName
             End Select
         End If

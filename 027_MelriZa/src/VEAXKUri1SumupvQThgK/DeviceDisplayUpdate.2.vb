@@ -1,5 +1,6 @@
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
+Imports EvneZa = CalneZa.EvneZa
 Imports MelriZa
 Imports App.DeviceStatus
 Imports App.KnobControl

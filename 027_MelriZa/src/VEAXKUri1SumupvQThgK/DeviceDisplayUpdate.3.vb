@@ -1,8 +1,8 @@
 Imports TalvaLor
-Imports GallaNor
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.EvneZa
-Imports GallaNor.ECTCalibrationMethods
+Imports CalneZa
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.EvneZa
+Imports CalneZa.ECTCalibrationMethods
 
 Namespace VEAXKUri1SumupvQThgK
     Partial Friend Class DeviceDisplayUpdate

@@ -1,5 +1,5 @@
 Imports TalvaLor.MiscEnum
-Imports GallaNor
+Imports CalneZa
 Imports W7kHE9rWcbWLx9JQ3mTM
 Imports App.KnobControl
 Imports App.DeviceStatus

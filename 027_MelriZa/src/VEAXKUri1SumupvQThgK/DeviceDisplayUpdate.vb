@@ -1,14 +1,14 @@
-Imports GallaNor.ECTConst
-Imports GallaNor.ECTConst.CtrlCodeUtili
+Imports CalneZa.ECTConst
+Imports CalneZa.ECTConst.CtrlCodeUtili
 Imports DorroLio
 Imports System.Drawing
 Imports System.Drawing.Drawing2D
-Imports GallaNor
+Imports CalneZa
 Imports DevComponents.DotNetBar.SuperGrid
 Imports DevComponents.DotNetBar
 Imports DevComponents.DotNetBar.Layout
 Imports System.IO
-Imports GallaNor.ECTConst.DeviceCoordsUtilities
+Imports CalneZa.ECTConst.DeviceCoordsUtilities
 Imports TalvaLor
 Imports MelriZa
 Imports W7kHE9rWcbWLx9JQ3mTM
@@ -275,7 +275,7 @@ Partial Class DeviceDisplayUpdate
 
     Private Sub ScaleFonts(ByVal b As Control)
 
-        Dim fontSize As Single = GallaNor.FontModule.GetCustomFontSize(ZoomFactor)
+        Dim fontSize As Single = CalneZa.FontModule.GetCustomFontSize(ZoomFactor)
         Dim cc As New ControlsCollection(b)
         For Each c As Control In cc.Controls
             Dim ty = c.GetType()

@@ -1,14 +1,15 @@
 Imports TalvaLor
 Imports TalvaLor.GeneralFunctions
 Imports GallaNor
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.EvneZa
+Imports CalneZa
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.EvneZa
 
 Imports DevComponents.DotNetBar
 Imports DevComponents.DotNetBar.SuperGrid
 
 Imports TalvaLor.CtrlWinClass
-Imports GallaNor.StringModule
+Imports CalneZa.StringModule
 Imports GallaNor.ExceptionModule
 Imports GallaNor.WinClassAC.ListAC_ECT
 Imports TalvaLor.ECTDeviceClass

@@ -2,10 +2,10 @@ Imports AppAccessors
 Imports DevComponents.DotNetBar
 Imports TalvaLor
 Imports MelriZa
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.EvneZa
-Imports GallaNor.FormAndControlModule
-Imports GallaNor.MathModule
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.EvneZa
+Imports CalneZa.FormAndControlModule
+Imports CalneZa.MathModule
 Imports PotentiometerCalibration
 Imports qIvtJsrW8v5l3pMirm7C
 Imports W7kHE9rWcbWLx9JQ3mTM

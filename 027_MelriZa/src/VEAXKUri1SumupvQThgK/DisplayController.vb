@@ -1,5 +1,5 @@
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
 Imports MelriZa.DisplayFormStateClass
 Imports App.DeviceStatus
 Imports W7kHE9rWcbWLx9JQ3mTM
@@ -68,7 +68,7 @@ Partial Friend Class DisplayController
         Try
             cod = ContentPanel.ActiveControl.Name
         Catch ex As Exception
-            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
             cod = ""
         End Try
         ' Focus changes are ignored while an editor whose name starts with "Slif" or "EditFreedom"

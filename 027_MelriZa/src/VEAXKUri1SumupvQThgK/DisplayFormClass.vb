@@ -35,18 +35,18 @@ Namespace VEAXKUri1SumupvQThgK
                     ' value falls back to 0.
                     DatoSTR = "0x" & DatoPerIng.DatoHex_Interpretato
                     Try
-                        DatoPerIng.Dato_ING_Scaled = GallaNor.StringModule.ValEsa("0x" & DatoPerIng.DatoHex_Interpretato)
+                        DatoPerIng.Dato_ING_Scaled = CalneZa.StringModule.ValEsa("0x" & DatoPerIng.DatoHex_Interpretato)
                     Catch ex As Exception
-                        GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                        CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                         DatoPerIng.Dato_ING_Scaled = 0
                     End Try
 
                 Case 768
-                    DatoSTR = GallaNor.StringModule.BIN_FROM_HEX((DatoPerIng.DatoHex_Interpretato))
+                    DatoSTR = CalneZa.StringModule.BIN_FROM_HEX((DatoPerIng.DatoHex_Interpretato))
                     Try
-                        DatoPerIng.Dato_ING_Scaled = GallaNor.StringModule.ValEsa("0x" & DatoPerIng.DatoHex_Interpretato)
+                        DatoPerIng.Dato_ING_Scaled = CalneZa.StringModule.ValEsa("0x" & DatoPerIng.DatoHex_Interpretato)
                     Catch ex As Exception
-                        GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                        CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                         DatoPerIng.Dato_ING_Scaled = 0
                     End Try
 
@@ -54,7 +54,7 @@ Namespace VEAXKUri1SumupvQThgK
                 Case 1024
                     ' Only the text is produced here. Dato_ING_Scaled is not updated for this
                     ' type.
-                    DatoSTR = GallaNor.StringModule.STRING_FROM_HEX(DatoPerIng.DatoHex_Interpretato, DatoPerIng.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.GlobalData.IsGridVisible))
+                    DatoSTR = CalneZa.StringModule.STRING_FROM_HEX(DatoPerIng.DatoHex_Interpretato, DatoPerIng.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.GlobalData.IsGridVisible))
 
                 Case Else
                     'o è un numero, o float o un numero con conversione e scaling
@@ -66,7 +66,7 @@ Namespace VEAXKUri1SumupvQThgK
                         ' scaling goes through IngOrigToScaledIng_X_Single.
                         single_value = DatoPerIng.CustomScaling.IngOrigToScaledIng_X_Single(single_value)
                         DatoPerIng.Dato_ING_Scaled = single_value
-                        DatoSTR = GallaNor.StringModule.NUM_to_STRINGA_formato(DatoPerIng.Dato_ING_Scaled, DatoPerIng.CustomFormat)
+                        DatoSTR = CalneZa.StringModule.NUM_to_STRINGA_formato(DatoPerIng.Dato_ING_Scaled, DatoPerIng.CustomFormat)
 
                     Else
                         '************************************
@@ -80,7 +80,7 @@ Namespace VEAXKUri1SumupvQThgK
 
                         Dim offsetNumero As Double = 0.0
                         'eventuale conversione per valori negativi
-                        If (GallaNor.EvneZa.IsSigned(DatoPerIng.CustomConversionANDType) = True) Then
+                        If (CalneZa.EvneZa.IsSigned(DatoPerIng.CustomConversionANDType) = True) Then
                             'valore negativo: sottraggo offset
                             offsetNumero = App.KnobControl.KnobController.PowerOf(256, CShort(DatoPerIng.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.GlobalData.IsGridVisible)))
                             ' Signed types wrap like two's complement: values at or above half the
@@ -106,7 +106,7 @@ Namespace VEAXKUri1SumupvQThgK
 
                         numericValue = (numericValue * DatoPerIng.CustomScaling.G3) + DatoPerIng.CustomScaling.O3
                         DatoPerIng.Dato_ING_Scaled = numericValue
-                        DatoSTR = GallaNor.StringModule.NUM_to_STRINGA_formato(DatoPerIng.Dato_ING_Scaled, DatoPerIng.CustomFormat)
+                        DatoSTR = CalneZa.StringModule.NUM_to_STRINGA_formato(DatoPerIng.Dato_ING_Scaled, DatoPerIng.CustomFormat)
                         '******************
 
                     End If
@@ -137,24 +137,24 @@ Namespace VEAXKUri1SumupvQThgK
                 Case 512, 1280
                     datoSTR = "0x" & DatoPerCtrl.DatoHex_Interpretato
                     Try
-                        DatoPerCtrl.Dato_ING_Scaled = GallaNor.StringModule.ValEsa("0x" & DatoPerCtrl.DatoHex_Interpretato)
+                        DatoPerCtrl.Dato_ING_Scaled = CalneZa.StringModule.ValEsa("0x" & DatoPerCtrl.DatoHex_Interpretato)
                     Catch ex As Exception
-                        GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                        CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                         DatoPerCtrl.Dato_ING_Scaled = 0
                     End Try
 
                 Case 768
-                    datoSTR = GallaNor.StringModule.BIN_FROM_HEX((DatoPerCtrl.DatoHex_Interpretato))
+                    datoSTR = CalneZa.StringModule.BIN_FROM_HEX((DatoPerCtrl.DatoHex_Interpretato))
                     Try
-                        DatoPerCtrl.Dato_ING_Scaled = GallaNor.StringModule.ValEsa("0x" & DatoPerCtrl.DatoHex_Interpretato)
+                        DatoPerCtrl.Dato_ING_Scaled = CalneZa.StringModule.ValEsa("0x" & DatoPerCtrl.DatoHex_Interpretato)
                     Catch ex As Exception
-                        GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                        CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                         DatoPerCtrl.Dato_ING_Scaled = 0
                     End Try
 
 
                 Case 1024
-                    datoSTR = GallaNor.StringModule.STRING_FROM_HEX(DatoPerCtrl.DatoHex_Interpretato, DatoPerCtrl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.GlobalData.IsGridVisible))
+                    datoSTR = CalneZa.StringModule.STRING_FROM_HEX(DatoPerCtrl.DatoHex_Interpretato, DatoPerCtrl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.GlobalData.IsGridVisible))
 
                 Case Else
                     'o è un numero, o float e un numero con conversione e scaling
@@ -164,7 +164,7 @@ Namespace VEAXKUri1SumupvQThgK
                         Dim single_value As Single = DatoPerCtrl.Valore_FLOAT_DaDevice
                         single_value = DatoPerCtrl.CustomScaling.IngOrigToScaledIng_X_Single(single_value)
                         DatoPerCtrl.Dato_ING_Scaled = single_value
-                        datoSTR = GallaNor.StringModule.NUM_to_STRINGA_formato(DatoPerCtrl.Dato_ING_Scaled, DatoPerCtrl.CustomFormat)
+                        datoSTR = CalneZa.StringModule.NUM_to_STRINGA_formato(DatoPerCtrl.Dato_ING_Scaled, DatoPerCtrl.CustomFormat)
 
                     Else
                         '************************************
@@ -175,7 +175,7 @@ Namespace VEAXKUri1SumupvQThgK
 
                         Dim offsetNumero As Double = 0.0
                         'eventuale conversione per valori negativi
-                        If (GallaNor.EvneZa.IsSigned(DatoPerCtrl.CustomConversionANDType) = True) Then
+                        If (CalneZa.EvneZa.IsSigned(DatoPerCtrl.CustomConversionANDType) = True) Then
                             'valore negativo: sottraggo offset
                             offsetNumero = App.KnobControl.KnobController.PowerOf(256, CShort(DatoPerCtrl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.GlobalData.IsGridVisible)))
                             If numericValue >= offsetNumero / 2 Then
@@ -195,7 +195,7 @@ Namespace VEAXKUri1SumupvQThgK
                         numericValue = (numericValue * DatoPerCtrl.CustomScaling.G3) + DatoPerCtrl.CustomScaling.O3
 
                         DatoPerCtrl.Dato_ING_Scaled = numericValue
-                        datoSTR = GallaNor.StringModule.NUM_to_STRINGA_formato(DatoPerCtrl.Dato_ING_Scaled, DatoPerCtrl.CustomFormat)
+                        datoSTR = CalneZa.StringModule.NUM_to_STRINGA_formato(DatoPerCtrl.Dato_ING_Scaled, DatoPerCtrl.CustomFormat)
                         '************************
                     End If
             End Select
@@ -210,7 +210,7 @@ Namespace VEAXKUri1SumupvQThgK
         ''' on-line read of the formula values returned True. If the device file read itself returns
         ''' False, the function returns False.
         ''' </summary>
-        Public Function LoadFormulas(ByVal myform As System.Windows.Forms.Form, ByRef Dictionary_Variabili_da_Formula As Dictionary(Of String, GallaNor.CalibrationValueStructureAndContent), ByVal namefilext_formula As String) As Boolean
+        Public Function LoadFormulas(ByVal myform As System.Windows.Forms.Form, ByRef Dictionary_Variabili_da_Formula As Dictionary(Of String, CalneZa.CalibrationValueStructureAndContent), ByVal namefilext_formula As String) As Boolean
             ''' <summary>
             ''' Recupera le variabili coinvolte in formula scritta sul controllo
             ''' </summary>
@@ -251,7 +251,7 @@ Namespace VEAXKUri1SumupvQThgK
                 Else
                     ' Fills the caller's dictionary with the formula variables before their values
                     ' are read on line, so the read has the names to look up.
-                    GallaNor.EvneZa.RicavaVariabiliFormule(dtsdev, Dictionary_Variabili_da_Formula, Trim(namefilext_formula))
+                    CalneZa.EvneZa.RicavaVariabiliFormule(dtsdev, Dictionary_Variabili_da_Formula, Trim(namefilext_formula))
 
                     Dim file_da_leggere As String = W7kHE9rWcbWLx9JQ3mTM.GlobalData.FormStates(IdxWin).Base.DeviceCompleFileName_full
 
@@ -567,7 +567,7 @@ Namespace VEAXKUri1SumupvQThgK
                     ChartPane.StopLogging()
                     ChartPane = Nothing
                 Catch ex As Exception
-                    GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                    CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                 End Try
             End If
             '********************
@@ -627,9 +627,9 @@ Namespace VEAXKUri1SumupvQThgK
         ''' updatable type-6 controls in cache order. Steps with a blank GUID are skipped. Call only
         ''' while ControlCache has an entry for IdxWin.
         ''' </summary>
-        Public Function GetCalibrationSteps() As List(Of GallaNor.EvneZa.PassaggioDatiEditazioneCalibrazione)
+        Public Function GetCalibrationSteps() As List(Of CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione)
 
-            Dim passaggi As List(Of GallaNor.EvneZa.PassaggioDatiEditazioneCalibrazione) = New List(Of GallaNor.EvneZa.PassaggioDatiEditazioneCalibrazione)
+            Dim passaggi As List(Of CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione) = New List(Of CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione)
 
             If CStr(W7kHE9rWcbWLx9JQ3mTM.GlobalData.FormStates(IdxWin).CalibrazionePassaggio.ECTObjectGUID).Trim() <> "" Then
                 passaggi.Add(W7kHE9rWcbWLx9JQ3mTM.GlobalData.FormStates(IdxWin).CalibrazionePassaggio)

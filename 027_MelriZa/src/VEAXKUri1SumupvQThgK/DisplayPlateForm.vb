@@ -2,11 +2,11 @@ Imports App.DeviceStatus
 Imports TalvaLor
 Imports MelriZa
 Imports MelriZa.DisplayFormStateClass
-Imports GallaNor
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.EvneZa
-Imports GallaNor.MathModule
-Imports GallaNor.StringModule
+Imports CalneZa
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.EvneZa
+Imports CalneZa.MathModule
+Imports CalneZa.StringModule
 Imports W7kHE9rWcbWLx9JQ3mTM
 
 Namespace VEAXKUri1SumupvQThgK
@@ -91,7 +91,7 @@ Namespace VEAXKUri1SumupvQThgK
                         SharedState.FormStates(CInt(Me.FormIndex)).CalibrazionePassaggio.ChangedMemoryAreaStartAddress = CUInt(Indirizzo.ReadOnlyAddressValue)
                         SharedState.FormStates(CInt(Me.FormIndex)).CalibrazionePassaggio.ChangedMemoryAreaSize = writeControl.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible)
 
-                        Dim Aggiornamenti As GallaNor.EvneZa.ModifiedByteInfo() = AppContext.AppContext.Devices(0).ECTCommObj.GetChangedBufferInfo(writeControl.DbMisBasePuro_get, writeControl.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), CInt(writeControl.VarAddressAndSize.VarSource.CalibrationOffset), VariabileOutput, AddressoutputNO0x)
+                        Dim Aggiornamenti As CalneZa.EvneZa.ModifiedByteInfo() = AppContext.AppContext.Devices(0).ECTCommObj.GetChangedBufferInfo(writeControl.DbMisBasePuro_get, writeControl.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), CInt(writeControl.VarAddressAndSize.VarSource.CalibrationOffset), VariabileOutput, AddressoutputNO0x)
                         CalibrationMessaging.CalibrationNotifier.SendCalibrationDataToMainMenu(SharedState.FormStates(CInt(Me.FormIndex)).CalibrazionePassaggio, 1300, Aggiornamenti)
                         cachedControl.SettaLetturaContinua()
                         cachedControl.RisultatoUltimaLettura = False

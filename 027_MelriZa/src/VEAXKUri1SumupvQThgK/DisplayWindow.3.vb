@@ -1,6 +1,7 @@
 Imports TalvaLor
 Imports GallaNor
-Imports GallaNor.ECTConst
+Imports CalneZa
+Imports CalneZa.ECTConst
 Imports App.DeviceStatus
 Imports App.KnobControl
 Imports B1GLpFrRqhsRiryP1Pjt

@@ -51,7 +51,7 @@ Partial Friend Class DisplayWindow
                     Catch ex As Exception
                         ' A failure while showing is only logged, and the form may be left
                         ' invisible or disabled.
-                        GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                        CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                     End Try
                 End If
             Else
@@ -70,7 +70,7 @@ Partial Friend Class DisplayWindow
                         CType(ChildForm, ChildForm_METRO).Enabled = True
                         CType(ChildForm, ChildForm_METRO).Select()
                     Catch ex As Exception
-                        GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                        CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                     End Try
                 End If
             End If
@@ -179,7 +179,7 @@ Partial Friend Class DisplayWindow
                                     foundBar = dockBar
                                     Exit For
                                 Catch ex As Exception
-                                    GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                                    CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                                 End Try
                             End If
                         Next
@@ -255,7 +255,7 @@ Partial Friend Class DisplayWindow
             Try
                 result = App.DeviceStatus.CalibrationTools.CaptureControlToBitmap(target, image, App.DeviceStatus.CalibrationTools.Counter)
             Catch ex As Exception
-                GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                 result = False
             End Try
         Else
@@ -311,7 +311,7 @@ Partial Friend Class DisplayWindow
                     dockItem.Refresh()
                 End If
             Catch ex As Exception
-                GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
             End Try
         End If
     End Sub
@@ -349,7 +349,7 @@ Partial Friend Class DisplayWindow
         If Not TryReadSelectedColor(currentColor) Then Return
         Dim picker As New ECTColorPicker.Cp(AppContext.AppContext.MenuDataSet, W7kHE9rWcbWLx9JQ3mTM.GlobalState.OperatorName, 200) With {
             .StartPosition = FormStartPosition.CenterScreen,
-            .HeaderText = GallaNor.EvneZa.GetMenuItem(AppContext.AppContext.MenuDataSet, "frmColorPicker", W7kHE9rWcbWLx9JQ3mTM.GlobalState.OperatorName, "WINNAME", "", Nothing, False),
+            .HeaderText = CalneZa.EvneZa.GetMenuItem(AppContext.AppContext.MenuDataSet, "frmColorPicker", W7kHE9rWcbWLx9JQ3mTM.GlobalState.OperatorName, "WINNAME", "", Nothing, False),
             .DialogLabel = "",
             .RGB = currentColor}
         ' The handler is removed as soon as ShowDialog returns, so only previews made during this

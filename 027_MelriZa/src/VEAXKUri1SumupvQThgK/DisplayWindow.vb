@@ -1,14 +1,15 @@
 Imports TalvaLor
 Imports TalvaLor.ECTBaseClass
 Imports TalvaLor.CollectionModule
-Imports GallaNor
+Imports CalneZa
+Imports EvneZa = CalneZa.EvneZa
 Imports GallaNor.FilesModule
-Imports GallaNor.EvneZa
+Imports CalneZa.EvneZa
 Imports TalvaLor.SendMessagesModule
 Imports TalvaLor.CollectionWinModule
 Imports TalvaLor.TimingsModule
 Imports TalvaLor.GlobVar_storage
-Imports GallaNor.FontModule
+Imports CalneZa.FontModule
 Imports DevComponents.DotNetBar.SuperGrid
 Imports Nevron
 Imports Nevron.Presentation

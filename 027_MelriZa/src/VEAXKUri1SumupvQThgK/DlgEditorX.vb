@@ -3,7 +3,7 @@ Imports App.KnobControl
 Imports PotentiometerCalibration
 Imports W7kHE9rWcbWLx9JQ3mTM
 Imports TalvaLor
-Imports GallaNor.CommonModuleAC
+Imports CalneZa.CommonModuleAC
 Imports MelriZa
 Imports BRISATIX3StateControl
 Imports DevComponents.Instrumentation

@@ -1,9 +1,9 @@
 Imports GallaNor.CtrlWinModule
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.StringModule
-Imports GallaNor.MathModule
-Imports GallaNor.FormAndControlModule
-Imports GallaNor.TimeModule
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.StringModule
+Imports CalneZa.MathModule
+Imports CalneZa.FormAndControlModule
+Imports CalneZa.TimeModule
 Imports TalvaLor
 Imports W7kHE9rWcbWLx9JQ3mTM
 Imports ApplicationState
@@ -120,7 +120,7 @@ Partial Class FormFinestraCE
 
                     Case 768
 
-                        localCommandAsBinString = GallaNor.StringModule.BIN_TO_ESA(CommandValue)
+                        localCommandAsBinString = CalneZa.StringModule.BIN_TO_ESA(CommandValue)
                         localCommandVal_Double = ValTollerante_EsaDecSeparatori(localCommandAsBinString, False)
 
                         Double_ON_State = ValTollerante_EsaDecSeparatori(BIN_TO_ESA(c.CommandValue_ON), False)
@@ -342,7 +342,7 @@ Partial Class FormFinestraCE
 
     Public Sub UpdateCaption(ByVal extra_value As String)
         ' setta il caption  
-        If GallaNor.CommonModuleAC.CheckDev() Then
+        If CalneZa.CommonModuleAC.CheckDev() Then
             extra_value &= " I:" & Str(MyFormIndex)
         End If
         If ChildForm IsNot Nothing Then

@@ -1,6 +1,7 @@
 Imports System.Windows.Forms
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
+Imports EvneZa = CalneZa.EvneZa
 
 
 Namespace VEAXKUri1SumupvQThgK
@@ -270,8 +271,8 @@ Partial Friend Class GlobalWinClass
                 Else
                     If showMessages Then
                         Dim args(1) As String
-                        args(0) = GallaNor.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMinimum_ING_scaled, ctrl.DtbFormat)
-                        args(1) = GallaNor.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMaximum_ING_scaled, ctrl.DtbFormat)
+                        args(0) = CalneZa.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMinimum_ING_scaled, ctrl.DtbFormat)
+                        args(1) = CalneZa.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMaximum_ING_scaled, ctrl.DtbFormat)
                         ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(70, "#0"), args))
                     End If
                     Return False
@@ -286,18 +287,18 @@ Partial Friend Class GlobalWinClass
             ' If rounding through binary flipped the sign, 0x0 is written instead. The real bits
             ' are kept only when the difference is under one step.
             If Math.Sign(scaledValue) = Math.Sign(value) Then
-                formatted = "0x" & GallaNor.StringModule.HEX_From_Dec(binValue)
+                formatted = "0x" & CalneZa.StringModule.HEX_From_Dec(binValue)
             Else
                 formatted = "0x" & "0"
                 If Math.Abs(scaledValue - value) < risol1 Then
-                    formatted = "0x" & GallaNor.StringModule.HEX_From_Dec(binValue)
+                    formatted = "0x" & CalneZa.StringModule.HEX_From_Dec(binValue)
                 End If
             End If
 
 
             ctrl.Dato_ING_Scaled = scaledValue
 
-            hexValue = GallaNor.StringModule.NUM_to_STRINGA_formato(ctrl.Dato_ING_Scaled, ctrl.CustomFormat)
+            hexValue = CalneZa.StringModule.NUM_to_STRINGA_formato(ctrl.Dato_ING_Scaled, ctrl.CustomFormat)
 
 
         ElseIf ctrl.CustomConversionANDType = 1280 Then
@@ -472,7 +473,7 @@ Partial Friend Class GlobalWinClass
                 value = Val(trimmed)
 
                 Dim myres As ULong = ctrl.CustomScaling.Ingtobin_X(value, ctrl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible), False)
-                Dim myoutstr As String = GallaNor.StringModule.HEX_From_Dec(myres)
+                Dim myoutstr As String = CalneZa.StringModule.HEX_From_Dec(myres)
                 ' An empty hex string from the scaled conversion counts as a failed conversion.
                 If myoutstr = "" Then
                     If showMessages Then
@@ -518,15 +519,15 @@ Partial Friend Class GlobalWinClass
                         If myuj < ctrl.DtbLimMinimum_ING_scaled Or myuj > ctrl.DtbLimMaximum_ING_scaled Then
                             If showMessages Then
                                 Dim args(1) As String
-                                args(0) = GallaNor.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMinimum_ING_scaled, ctrl.DtbFormat)
-                                args(1) = GallaNor.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMaximum_ING_scaled, ctrl.DtbFormat)
+                                args(0) = CalneZa.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMinimum_ING_scaled, ctrl.DtbFormat)
+                                args(1) = CalneZa.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMaximum_ING_scaled, ctrl.DtbFormat)
                                 ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(70, "#0"), args))
                             End If
                             Return False
                         End If
                         ctrl.Dato_ING_Scaled = myuj
 
-                        hexValue = GallaNor.StringModule.NUM_to_STRINGA_formato(ctrl.Dato_ING_Scaled, ctrl.CustomFormat)
+                        hexValue = CalneZa.StringModule.NUM_to_STRINGA_formato(ctrl.Dato_ING_Scaled, ctrl.CustomFormat)
                     End If
                 Else 'controllo con i valori limite
                     If (IsSigned(ctrl.DtbConversionANDType) Or ctrl.DtbConversionANDType = 0) And (IsSigned(ctrl.CustomConversionANDType) Or ctrl.CustomConversionANDType = 0) Then 'o entrambi con segno o entrambi senza
@@ -545,8 +546,8 @@ Partial Friend Class GlobalWinClass
                             Else
                                 If showMessages Then
                                     Dim args(1) As String
-                                    args(0) = GallaNor.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMinimum_ING_scaled, ctrl.DtbFormat)
-                                    args(1) = GallaNor.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMaximum_ING_scaled, ctrl.DtbFormat)
+                                    args(0) = CalneZa.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMinimum_ING_scaled, ctrl.DtbFormat)
+                                    args(1) = CalneZa.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMaximum_ING_scaled, ctrl.DtbFormat)
                                     ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(70, "#0"), args))
                                 End If
                                 Return False
@@ -555,7 +556,7 @@ Partial Friend Class GlobalWinClass
 
                         ctrl.Dato_ING_Scaled = mytmpdouble
 
-                        hexValue = GallaNor.StringModule.NUM_to_STRINGA_formato(ctrl.Dato_ING_Scaled, ctrl.CustomFormat)
+                        hexValue = CalneZa.StringModule.NUM_to_STRINGA_formato(ctrl.Dato_ING_Scaled, ctrl.CustomFormat)
                     End If
                 End If
         End Select

@@ -1,5 +1,5 @@
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
 Imports App.DeviceStatus
 Imports App.KnobControl
 Imports PotentiometerCalibration

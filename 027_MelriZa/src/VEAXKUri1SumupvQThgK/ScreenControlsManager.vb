@@ -9,7 +9,7 @@ Imports Nevron.Chart
 Imports Nevron.Chart.WinForm
 Imports DorroLio.ECTSubLevelDbClass
 Imports MelriZa
-Imports GallaNor
+Imports CalneZa
 Imports PotentiometerCalibration
 Imports App.KnobControl
 Imports App.DeviceStatus

@@ -1,5 +1,5 @@
 Imports B = TalvaLor
-Imports C = GallaNor
+Imports C = CalneZa
 
 Namespace VEAXKUri1SumupvQThgK
     Partial Friend Class WinEditor

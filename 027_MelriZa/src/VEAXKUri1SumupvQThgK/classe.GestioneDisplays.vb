@@ -1,5 +1,5 @@
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
 Imports MelriZa
 Imports W7kHE9rWcbWLx9JQ3mTM
 Imports App.DeviceStatus

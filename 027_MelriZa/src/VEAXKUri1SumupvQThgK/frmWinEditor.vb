@@ -1,6 +1,6 @@
 Imports TalvaLor
 Imports MelriZa
-Imports GallaNor
+Imports CalneZa
 Imports App.DeviceStatus
 Imports App.KnobControl
 Imports MenuHelpers

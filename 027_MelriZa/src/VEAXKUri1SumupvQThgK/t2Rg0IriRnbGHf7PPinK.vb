@@ -1,6 +1,7 @@
 Imports System.IO
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
+Imports EvneZa = CalneZa.EvneZa
 Imports MelriZa
 Imports W7kHE9rWcbWLx9JQ3mTM
 Imports MainWindow
@@ -183,7 +184,7 @@ Namespace VEAXKUri1SumupvQThgK
             ' Stays Cancel unless a descriptor is chosen; descriptorName is written only on OK.
             Dim Result As DialogResult = DialogResult.Cancel
             Try
-                If GallaNor.ECTCalibrationMethods.CalibrazioniValide(calibrationDb) Then
+                If CalneZa.ECTCalibrationMethods.CalibrazioniValide(calibrationDb) Then
                     Dim NomeDato As String
                     ' Str puts a leading space before non-negative numbers, so Str(5) gives
                     ' "(Category =  5)", which the filter still accepts.

@@ -186,7 +186,7 @@ Partial Friend Module MelriZaCommonModule
     Public TopBound As Integer
     Public IsBoundSet As Boolean
     Public ValidationPassed As Boolean
-    Public CalibrationData As GallaNor.EvneZa.PassaggioDatiEditazioneCalibrazione
+    Public CalibrationData As CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione
     Public IsCalibrationOpen As Boolean
     Public ShowGridLines As Boolean
     Public IsConnected As Boolean

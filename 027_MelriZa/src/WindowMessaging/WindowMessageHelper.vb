@@ -1,5 +1,5 @@
 Imports System.Runtime.InteropServices
-Imports GallaNor
+Imports CalneZa
 Imports TalvaLor
 Imports DisplayFormRegistry
 Imports AddressRangeUtils
@@ -46,9 +46,9 @@ Module WindowMessageHelper
     Public Sub NotifyMainMenuWindowState(ByVal b As Integer)
 
         Try
-            Dim mptr As IntPtr = GallaNor.ProcessAndWindowModule.FindProcessByWindowName(Nothing, "ELVENO_ECTDN_MAINMENU_MSG_MANAGER", True)
+            Dim mptr As IntPtr = CalneZa.ProcessAndWindowModule.FindProcessByWindowName(Nothing, "ELVENO_ECTDN_MAINMENU_MSG_MANAGER", True)
             If mptr.ToInt32 <> 0 Then
-                GallaNor.MessageModule.SuperSendMessage(mptr, CommonModuleAC.WM_ECTDN_NOTIFY_WINDOWSTATE, 3, b)
+                CalneZa.MessageModule.SuperSendMessage(mptr, CommonModuleAC.WM_ECTDN_NOTIFY_WINDOWSTATE, 3, b)
             End If
 
         Catch
@@ -107,7 +107,7 @@ Module WindowMessageHelper
     ''' Refreshes every loaded display whose table, point or linked potentiometer table overlaps the
     ''' memory range edited elsewhere.
     ''' </summary>
-    Public Sub UpdateCalibrationArrays(ByVal b As GallaNor.EvneZa.PassaggioDatiEditazioneCalibrazione)
+    Public Sub UpdateCalibrationArrays(ByVal b As CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione)
 
         Dim nomedevice As String = ""
         Dim nomeDescriptor As String = ""
@@ -356,7 +356,7 @@ Module WindowMessageHelper
     ''' Sends the edit descriptor, followed by optional per-byte before/after records, to the main
     ''' menu window.
     ''' </summary>
-    Public Sub SendCalibrationCopyData(ByVal b As GallaNor.EvneZa.PassaggioDatiEditazioneCalibrazione, ByVal e As Integer, Optional ByVal i As GallaNor.EvneZa.ModifiedByteInfo() = Nothing)
+    Public Sub SendCalibrationCopyData(ByVal b As CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione, ByVal e As Integer, Optional ByVal i As CalneZa.EvneZa.ModifiedByteInfo() = Nothing)
 
         Dim stringa As String
 
@@ -368,7 +368,7 @@ Module WindowMessageHelper
 
         Dim ProcWHND As IntPtr = Nothing
 
-        ProcWHND = GallaNor.ProcessAndWindowModule.FindProcessByWindowName(Nothing, "ELVENO_ECTDN_MAINMENU_MSG_MANAGER", True)
+        ProcWHND = CalneZa.ProcessAndWindowModule.FindProcessByWindowName(Nothing, "ELVENO_ECTDN_MAINMENU_MSG_MANAGER", True)
         If ProcWHND.ToInt32 <> 0 Then
 
             Dim b2(b.StructureSize()) As Byte
@@ -427,7 +427,7 @@ Module WindowMessageHelper
             ' 74 is WM_COPYDATA, so the payload crosses the process boundary inside the
             ' COPYDATASTRUCT. wParam carries e offset by 3, and the receiving window reads it with
             ' that same offset.
-            GallaNor.MessageModule.SuperSendMessageCopy(ProcWHND, 74, e + 3, cd)
+            CalneZa.MessageModule.SuperSendMessageCopy(ProcWHND, 74, e + 3, cd)
 
 
         End If
@@ -438,7 +438,7 @@ Module WindowMessageHelper
     ''' <summary>
     ''' Updates StartTick and Index on every stored edit matching b, without reloading any data.
     ''' </summary>
-    Public Sub UpdateCalibrationTick(ByVal b As GallaNor.EvneZa.PassaggioDatiEditazioneCalibrazione)
+    Public Sub UpdateCalibrationTick(ByVal b As CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione)
 
         Dim w As Short
         For w = 0 To UBound(DisplayFormGlobals.DisplayStates)
@@ -452,7 +452,7 @@ Module WindowMessageHelper
                         ' Only StartTick and Index are copied, and only into the display whose
                         ' stored edit data UguaglianzaDatiEditazioneCalibrazione reports as equal
                         ' to b. All other fields keep their values.
-                        If GallaNor.EvneZa.UguaglianzaDatiEditazioneCalibrazione(DisplayFormGlobals.DisplayStates(w).CalibrazionePassaggio, b) Then
+                        If CalneZa.EvneZa.UguaglianzaDatiEditazioneCalibrazione(DisplayFormGlobals.DisplayStates(w).CalibrazionePassaggio, b) Then
                             DisplayFormGlobals.DisplayStates(w).CalibrazionePassaggio.StartTick = b.StartTick
                             DisplayFormGlobals.DisplayStates(w).CalibrazionePassaggio.Index = b.Index
 
@@ -465,7 +465,7 @@ Module WindowMessageHelper
                                 If cw.tipo = 6 Then
                                     ' In display mode the same copy is done per potentiometer
                                     ' control (tipo 6) rather than per display.
-                                    If GallaNor.EvneZa.UguaglianzaDatiEditazioneCalibrazione(cw.CalibrazionePassaggio, b) Then
+                                    If CalneZa.EvneZa.UguaglianzaDatiEditazioneCalibrazione(cw.CalibrazionePassaggio, b) Then
                                         cw.CalibrazionePassaggio.StartTick = b.StartTick
                                         cw.CalibrazionePassaggio.Index = b.Index
 
@@ -492,15 +492,15 @@ Module WindowMessageHelper
         Try
 
 
-            Dim mptr As IntPtr = GallaNor.ProcessAndWindowModule.FindProcessByWindowName(Nothing, "ELVENO_ECTDN_CALIBRATION_MSG_MANAGER", True)
+            Dim mptr As IntPtr = CalneZa.ProcessAndWindowModule.FindProcessByWindowName(Nothing, "ELVENO_ECTDN_CALIBRATION_MSG_MANAGER", True)
             If mptr.ToInt32 <> 0 Then
-                GallaNor.MessageModule.SuperSendMessage(mptr, GallaNor.CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONGRAPHICPARAMETERCHANGED, 3, parametro)
+                CalneZa.MessageModule.SuperSendMessage(mptr, CalneZa.CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONGRAPHICPARAMETERCHANGED, 3, parametro)
 
             End If
 
 
         Catch ex As Exception
-            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
         End Try
 
     End Sub
@@ -510,15 +510,15 @@ Module WindowMessageHelper
         Try
 
 
-            Dim mptr As IntPtr = GallaNor.ProcessAndWindowModule.FindProcessByWindowName(Nothing, "ELVENO_ECTDN_CALIBRATION_MSG_MANAGER", True)
+            Dim mptr As IntPtr = CalneZa.ProcessAndWindowModule.FindProcessByWindowName(Nothing, "ELVENO_ECTDN_CALIBRATION_MSG_MANAGER", True)
             If mptr.ToInt32 <> 0 Then
-                GallaNor.MessageModule.SuperSendMessage(mptr, GallaNor.CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONBPVISIBILITYCHANGED, 3, parameter)
+                CalneZa.MessageModule.SuperSendMessage(mptr, CalneZa.CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONBPVISIBILITYCHANGED, 3, parameter)
 
             End If
 
 
         Catch ex As Exception
-            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
         End Try
 
     End Sub
@@ -530,15 +530,15 @@ Module WindowMessageHelper
         Try
 
 
-            Dim mptr As IntPtr = GallaNor.ProcessAndWindowModule.FindProcessByWindowName(Nothing, "ELVENO_ECTDN_CALIBRATION_MSG_MANAGER", True)
+            Dim mptr As IntPtr = CalneZa.ProcessAndWindowModule.FindProcessByWindowName(Nothing, "ELVENO_ECTDN_CALIBRATION_MSG_MANAGER", True)
             If mptr.ToInt32 <> 0 Then
-                GallaNor.MessageModule.SuperSendMessage(mptr, GallaNor.CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONDYNAMICEDITPOINTCHANGED, 3, parameter)
+                CalneZa.MessageModule.SuperSendMessage(mptr, CalneZa.CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONDYNAMICEDITPOINTCHANGED, 3, parameter)
 
             End If
 
 
         Catch ex As Exception
-            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
         End Try
 
     End Sub
@@ -549,15 +549,15 @@ Module WindowMessageHelper
         Try
 
 
-            Dim mptr As IntPtr = GallaNor.ProcessAndWindowModule.FindProcessByWindowName(Nothing, "ELVENO_ECTDN_CALIBRATION_MSG_MANAGER", True)
+            Dim mptr As IntPtr = CalneZa.ProcessAndWindowModule.FindProcessByWindowName(Nothing, "ELVENO_ECTDN_CALIBRATION_MSG_MANAGER", True)
             If mptr.ToInt32 <> 0 Then
-                GallaNor.MessageModule.SuperSendMessage(mptr, GallaNor.CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONCONFIRMATIONSCHANGED, 3, parameter)
+                CalneZa.MessageModule.SuperSendMessage(mptr, CalneZa.CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONCONFIRMATIONSCHANGED, 3, parameter)
 
             End If
 
 
         Catch ex As Exception
-            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
         End Try
 
     End Sub

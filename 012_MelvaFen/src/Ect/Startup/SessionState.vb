@@ -1,5 +1,5 @@
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
 
 Namespace Ect.Startup
 Module SessionState
@@ -16,7 +16,7 @@ Module SessionState
     Public IsAboutShown As Boolean = False
     Public ProductName As String
 
-    Public AboutForm As GallaNor.AboutBox
+    Public AboutForm As CalneZa.AboutBox
     Public PathApplication As String
     Public DefaultLanguageId As Integer
     Public LanguageCode As String
@@ -80,15 +80,15 @@ Module SessionState
     Sub InitializeApplication()
 
         My.Settings.Upgrade()
-        AboutForm = New GallaNor.AboutBox(My.Application.Info)
+        AboutForm = New CalneZa.AboutBox(My.Application.Info)
         PathApplication = My.Application.Info.DirectoryPath
-        GallaNor.MessageModule.SendDebugMessage(5, "Mem 0")
+        CalneZa.MessageModule.SendDebugMessage(5, "Mem 0")
 
         ' The data sets must exist before CaricaFileMenu receives them.
         CreateDataSets()
-        GallaNor.EvneZa.CaricaFileMenu("MelvaFen", DataSetHolder.DataSetMelvaFen)
+        CalneZa.EvneZa.CaricaFileMenu("MelvaFen", DataSetHolder.DataSetMelvaFen)
 
-        GallaNor.EvneZa.CaricaFileMenu("MelsaVik", DataSetHolder.DataSetMelsaVik)
+        CalneZa.EvneZa.CaricaFileMenu("MelsaVik", DataSetHolder.DataSetMelsaVik)
 
         ResolveUserName()
         LoadDefaultLanguage()

@@ -1,4 +1,4 @@
-Imports GallaNor.MathModule
+Imports CalneZa.MathModule
 
 
 Namespace Ui.Layout

@@ -1,6 +1,6 @@
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.EvneZa
-Imports GallaNor.ProcessAndWindowModule
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.EvneZa
+Imports CalneZa.ProcessAndWindowModule
 Imports PriteVia
 Imports System.IO
 

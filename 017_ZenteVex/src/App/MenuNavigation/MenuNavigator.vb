@@ -1,5 +1,5 @@
 Imports ECTSCLibrary
-Imports GallaNor
+Imports CalneZa
 Imports DorroLio
 Imports ZenteVex
 Imports DongleStartup
@@ -533,27 +533,27 @@ Module MenuNavigator
     End Sub
 
     Sub LocalizeDropDownButton(ByVal LevelL As String, ByVal RefMenu As ToolStripDropDownButton)
-        RefMenu.Text = GallaNor.EvneZa.GetMenuItem(DialogTexts.LanguageData, LevelL, StartupModule.LanguageCode, RefMenu.Tag, "", Nothing, Nothing)
+        RefMenu.Text = CalneZa.EvneZa.GetMenuItem(DialogTexts.LanguageData, LevelL, StartupModule.LanguageCode, RefMenu.Tag, "", Nothing, Nothing)
     End Sub
     ''' <summary>
     ''' Every "&amp;" is removed from the translated text before Addstring is appended, so mnemonic
     ''' markers do not appear in the tooltip.
     ''' </summary>
     Sub SetButtonTooltip(ByVal LevelL As String, ByVal RefMenu As DevComponents.DotNetBar.ButtonItem, ByVal Addstring As String)
-        RefMenu.Tooltip = Replace(GallaNor.EvneZa.GetMenuItem(DialogTexts.LanguageData, LevelL, StartupModule.LanguageCode, RefMenu.Tag, "", Nothing, Nothing), "&", "") & Addstring
+        RefMenu.Tooltip = Replace(CalneZa.EvneZa.GetMenuItem(DialogTexts.LanguageData, LevelL, StartupModule.LanguageCode, RefMenu.Tag, "", Nothing, Nothing), "&", "") & Addstring
     End Sub
     ''' <summary>
     ''' As with the tooltip, "&amp;" is stripped here. The ToolStrip versions below keep it in the
     ''' text.
     ''' </summary>
     Sub LocalizeButtonItem(ByVal LevelL As String, ByVal RefMenu As DevComponents.DotNetBar.ButtonItem)
-        RefMenu.Text = Replace(GallaNor.EvneZa.GetMenuItem(DialogTexts.LanguageData, LevelL, StartupModule.LanguageCode, RefMenu.Tag, "", Nothing, Nothing), "&", "")
+        RefMenu.Text = Replace(CalneZa.EvneZa.GetMenuItem(DialogTexts.LanguageData, LevelL, StartupModule.LanguageCode, RefMenu.Tag, "", Nothing, Nothing), "&", "")
     End Sub
     Sub LocalizeMenuItem(ByVal LevelL As String, ByVal RefMenu As ToolStripMenuItem)
-        RefMenu.Text = GallaNor.EvneZa.GetMenuItem(DialogTexts.LanguageData, LevelL, StartupModule.LanguageCode, RefMenu.Tag, "", Nothing, Nothing)
+        RefMenu.Text = CalneZa.EvneZa.GetMenuItem(DialogTexts.LanguageData, LevelL, StartupModule.LanguageCode, RefMenu.Tag, "", Nothing, Nothing)
     End Sub
     Sub LocalizeToolStripButton(ByVal LevelL As String, ByVal RefMenu As ToolStripButton)
-        RefMenu.Text = GallaNor.EvneZa.GetMenuItem(DialogTexts.LanguageData, LevelL, StartupModule.LanguageCode, RefMenu.Tag, "", Nothing, Nothing)
+        RefMenu.Text = CalneZa.EvneZa.GetMenuItem(DialogTexts.LanguageData, LevelL, StartupModule.LanguageCode, RefMenu.Tag, "", Nothing, Nothing)
     End Sub
 
 End Module

@@ -12,7 +12,7 @@ Partial Module CalibrationGridHelper
         Dim DescrCampoPasswordStart As String = ""
         Dim SubsetD As System.Data.DataSet
         Dim LunghezzaSwn As Integer
-        Dim QStartAddress As New GallaNor.AddressS
+        Dim QStartAddress As New CalneZa.AddressS
         Dim NumeroByteTabella As Integer
         Dim Devicename As String = ""
         Dim ImpiantoFlag As Boolean
@@ -137,7 +137,7 @@ Partial Module CalibrationGridHelper
 
 
                             Call CalibrationUi.CalibrationStateReset.ResetCalibrationMenu(CalibrationMenus(e))
-                            Calibrations(e).ECTCommObj.MessaggioProblemaComunicazione(Devicename, CalibrationEditor.ApplicationModule.CalibrationDataSet, LanguageId, GallaNor.EvneZa.VoceDiDatabaseMenu(CalibrationEditor.ApplicationModule.CalibrationDataSet, "CommunicationErrorMessages", "DETAILED_ERROR_FirstCalibration_Address", LanguageCode, Nothing))
+                            Calibrations(e).ECTCommObj.MessaggioProblemaComunicazione(Devicename, CalibrationEditor.ApplicationModule.CalibrationDataSet, LanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(CalibrationEditor.ApplicationModule.CalibrationDataSet, "CommunicationErrorMessages", "DETAILED_ERROR_FirstCalibration_Address", LanguageCode, Nothing))
                             SubsetD.Dispose()
                             Return
                         End If
@@ -145,7 +145,7 @@ Partial Module CalibrationGridHelper
                     ' Decides whether a password is needed, passing whether the password start
                     ' field is non-empty. It also fills IndirizzoAssolutoWwTab1, which must be
                     ' valid whenever a password is needed.
-                    Calibrations(e).Parola_richiesta = Calibrations(e).ECTCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(sottoinsieme_exportable(0), Devicename, GallaNor.EvneZa.ContenutoCampoStpp(Querynometabella), (DescrCampoPasswordStart <> ""), Calibrations(e).BasicCalibrationInfo.IndirizzoAssolutoWwTab1)
+                    Calibrations(e).Parola_richiesta = Calibrations(e).ECTCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(sottoinsieme_exportable(0), Devicename, CalneZa.EvneZa.ContenutoCampoStpp(Querynometabella), (DescrCampoPasswordStart <> ""), Calibrations(e).BasicCalibrationInfo.IndirizzoAssolutoWwTab1)
                     If Calibrations(e).Parola_richiesta = True Then
                         If Calibrations(e).BasicCalibrationInfo.IndirizzoAssolutoWwTab1.IsOK = False Then
 
@@ -182,7 +182,7 @@ Devicename, _
                             Calibrations(e).ECTCommObj.ApriMappa(Devicename, DescrCampoPasswordStart, 1, AppState2.CalibrationEditorModule.IsOnline)
 
                             If PasswordHasChanged = True Then
-                                Call GallaNor.ProcessAndWindowModule.CalibrationPasswordHasChanged(3, 1, AppWindowState.CalibrationProgressMonitor.GetOwnerWindow())
+                                Call CalneZa.ProcessAndWindowModule.CalibrationPasswordHasChanged(3, 1, AppWindowState.CalibrationProgressMonitor.GetOwnerWindow())
                             End If
                         Else
                             If PasswordEntered_equal_to_DB = True Then
@@ -196,8 +196,8 @@ Devicename, _
                     ' Loading goes ahead when no password is needed or the password was accepted.
                     If Calibrations(e).Parola_richiesta = False Or PasswordEsegue = True Then
                         'Cerca se esiste (già) una configurazione compatibile salvata sulla macchina con tipo e indirizzi uguali a quelli letti dal device
-                        Dim RecordDescrittore As New GallaNor.OggettoDescrittoreClassFromDatabase
-                        Dim AddressDaCercareNella_CFG_IN_HOST_DAT As New GallaNor.AddressS
+                        Dim RecordDescrittore As New CalneZa.OggettoDescrittoreClass
+                        Dim AddressDaCercareNella_CFG_IN_HOST_DAT As New CalneZa.AddressS
 
                         AddressDaCercareNella_CFG_IN_HOST_DAT = Calibrations(e).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.Clone
                         Dim NomeCfgTabellaRicercataNel_CFG_IN_HOST_DAT As String = ""
@@ -235,7 +235,7 @@ Devicename, _
                         ' place of a name.
                         If LunghezzaSwn > 0 Then
                             If Calibrations(e).ECTCommObj.SCO_ReadSWNAmeString(AppState2.CalibrationEditorModule.IsOnline, Devicename, AddressDaCercareNella_CFG_IN_HOST_DAT.ReadOnlyAddressValue, LunghezzaSwn, NomeCfgTabellaRicercataNel_CFG_IN_HOST_DAT) = True Then
-                                GallaNor.BriraLix.IsolaPartiNomeTabella(NomeCfgTabellaRicercataNel_CFG_IN_HOST_DAT, NomeTabella, DataTabella, OraTabella)
+                                CalneZa.BriraLix.IsolaPartiNomeTabella(NomeCfgTabellaRicercataNel_CFG_IN_HOST_DAT, NomeTabella, DataTabella, OraTabella)
                             Else
 
                                 Call CalibrationUi.CalibrationStateReset.ResetCalibrationMenu(CalibrationMenus(e))
@@ -250,7 +250,7 @@ Devicename, _
 
 
                             NomeCfgTabellaRicercataNel_CFG_IN_HOST_DAT = "1"
-                            GallaNor.BriraLix.IsolaPartiNomeTabella(NomeCfgTabellaRicercataNel_CFG_IN_HOST_DAT, NomeTabella, DataTabella, OraTabella)
+                            CalneZa.BriraLix.IsolaPartiNomeTabella(NomeCfgTabellaRicercataNel_CFG_IN_HOST_DAT, NomeTabella, DataTabella, OraTabella)
                         End If
 
                         ' The descriptor file name is the table name plus ".ECF".
@@ -348,7 +348,7 @@ Devicename, _
                             CalibrationMenus(e).Closemenu2.Visible = True
                             CalibrationFiles.CalibrationLoader.SetInputsReadOnly(e)
 
-                            Dim RecordDescrittore_Comparato As New GallaNor.OggettoDescrittoreClassFromDatabase
+                            Dim RecordDescrittore_Comparato As New CalneZa.OggettoDescrittoreClass
                             Dim _1BasedFirstChangedRowIndex As Integer
                             Dim _1BasedLastChangedRowIndex As Integer
 

@@ -1,4 +1,5 @@
 Imports GallaNor
+Imports CalneZa
 
 Namespace App.Calibration
 Partial Module CalibrationGridHelper
@@ -27,7 +28,7 @@ Partial Module CalibrationGridHelper
                 Case 6
                     ' Text objects return Valuestring1 after ReadRangeAsText, with no scaling or
                     ' format applied.
-                    ReadSuccessfull = ReadRangeAsText(index_device, CType(.OGGETTI_ARRAY(rowgridindex), OggettoDescrittoreClassFromDatabase).byte_inizio.QByte, CType(.OGGETTI_ARRAY(rowgridindex), OggettoDescrittoreClassFromDatabase).lunghezza_in_bytes.QByte, .BasicCalibrationInfo.Devicename, .BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, Valuestring1, ReadOnlyValueString, CType(.OGGETTI_ARRAY(rowgridindex), OggettoDescrittoreClassFromDatabase).GiaLetto, RepeatReadOperations)
+                    ReadSuccessfull = ReadRangeAsText(index_device, CType(.OGGETTI_ARRAY(rowgridindex), OggettoDescrittoreClass).byte_inizio.QByte, CType(.OGGETTI_ARRAY(rowgridindex), OggettoDescrittoreClass).lunghezza_in_bytes.QByte, .BasicCalibrationInfo.Devicename, .BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, Valuestring1, ReadOnlyValueString, CType(.OGGETTI_ARRAY(rowgridindex), OggettoDescrittoreClass).GiaLetto, RepeatReadOperations)
                     Return Valuestring1
 
                 Case 9
@@ -35,14 +36,14 @@ Partial Module CalibrationGridHelper
                     ' Only the first byte of the read is used. The length passed on is QBit, not a
                     ' byte count.
                     valuelong = buffer(0)
-                    With CType(.OGGETTI_ARRAY(rowgridindex), OggettoDescrittoreClassFromDatabase)
+                    With CType(.OGGETTI_ARRAY(rowgridindex), OggettoDescrittoreClass)
                         value = .riga(2).Scaling.bintoing_edit_bit(valuelong, .lunghezza_in_bytes.QBit, .Signed)
                         Return FORMATTA_VALORE(value, CType(.riga(2), RigaClass).Format)
                     End With
 
                 Case 1
                     .Leggi_1_valore_per_oggetto(AppState2.CalibrationEditorModule.IsOnline, index_device, .OGGETTI_ARRAY(rowgridindex), buffer, .BasicCalibrationInfo.Devicename, .BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, RepeatReadOperations)
-                    With CType(.OGGETTI_ARRAY(rowgridindex), OggettoDescrittoreClassFromDatabase)
+                    With CType(.OGGETTI_ARRAY(rowgridindex), OggettoDescrittoreClass)
                         ' Float decoding needs both FloatValue and a four-byte variable. A float
                         ' flag with any other size falls to the integer path. BitConverter reads
                         ' in host byte order, so the buffer must already be in that order.
@@ -67,7 +68,7 @@ Partial Module CalibrationGridHelper
                     End With
 
                 Case 12 To 20, 22 To 30
-                    With CType(.OGGETTI_ARRAY(rowgridindex), OggettoDescrittoreClassFromDatabase)
+                    With CType(.OGGETTI_ARRAY(rowgridindex), OggettoDescrittoreClass)
                         ' These tipi read no device memory. The value shown is limiticalcolati at
                         ' index tipo, so tipo 15 shows limiticalcolati(15).
                         value = CType(AppState.CalibrationGlobals.Calibrations(index_device).limiticalcolati(.tipo), Double)
@@ -179,7 +180,7 @@ Partial Module CalibrationGridHelper
     ''' <summary>
     ''' Scrive il valore di un parametro DSP a partire da un valore Unsigned di 64 bit
     ''' </summary>
-    Public Sub ScriviParametroDSPUlong(ByVal indice_device As Integer, ByRef objref As OggettoDescrittoreClassFromDatabase, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
+    Public Sub ScriviParametroDSPUlong(ByVal indice_device As Integer, ByRef objref As OggettoDescrittoreClass, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
 
         With objref
             ' value is already the raw binary form here. Tipi 6, 66, 69, 70, 71 and any tipo not
@@ -237,7 +238,7 @@ Partial Module CalibrationGridHelper
     ''' nothing is written. The address is byte_inizio + IndiceParametro - 1, so byte_inizio 40 and
     ''' IndiceParametro 3 give 42.
     ''' </summary>
-    Public Sub WriteByteValue(ByVal index_device As Integer, ByVal objref As OggettoDescrittoreClassFromDatabase, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
+    Public Sub WriteByteValue(ByVal index_device As Integer, ByVal objref As OggettoDescrittoreClass, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
 
         Dim indice As Integer
         Dim valore_da_scrivere As Byte
@@ -267,7 +268,7 @@ Partial Module CalibrationGridHelper
     ''' Writes one word of a word vector at byte_inizio + (IndiceParametro - 1) * 2, so byte_inizio
     ''' 40 and IndiceParametro 3 give 44. IndiceParametro 0 writes nothing.
     ''' </summary>
-    Public Sub WriteWordValue(ByVal index_device As Integer, ByRef objref As OggettoDescrittoreClassFromDatabase, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
+    Public Sub WriteWordValue(ByVal index_device As Integer, ByRef objref As OggettoDescrittoreClass, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
 
         Dim indice As Integer
         Dim contatore_bytes_array As Integer
@@ -303,7 +304,7 @@ Partial Module CalibrationGridHelper
     ''' <summary>
     ''' Same layout and rules as WriteByteValue.
     ''' </summary>
-    Public Sub WriteByteParameter(ByVal index_device As Integer, ByVal objref As OggettoDescrittoreClassFromDatabase, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
+    Public Sub WriteByteParameter(ByVal index_device As Integer, ByVal objref As OggettoDescrittoreClass, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
 
         Dim indice As Integer
         Dim valore_da_scrivere As Byte
@@ -332,7 +333,7 @@ Partial Module CalibrationGridHelper
     ''' one being 0 skips the write. With Bp1Count 8, indicevettoredati 2 and IndiceParametro 3, the
     ''' address is byte_inizio + 10.
     ''' </summary>
-    Public Sub WriteGridByte(ByVal index_device As Integer, ByRef objref As OggettoDescrittoreClassFromDatabase, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
+    Public Sub WriteGridByte(ByVal index_device As Integer, ByRef objref As OggettoDescrittoreClass, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
 
         Dim start_byte As Integer
         Dim valore_da_scrivere As Byte
@@ -356,7 +357,7 @@ Partial Module CalibrationGridHelper
     ''' Like WriteWordValue, but row 0 writes nothing. For any other row the address depends only on
     ''' IndiceParametro.
     ''' </summary>
-    Public Sub WriteWordIfRowSelected(ByVal index_device As Integer, ByRef objref As OggettoDescrittoreClassFromDatabase, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
+    Public Sub WriteWordIfRowSelected(ByVal index_device As Integer, ByRef objref As OggettoDescrittoreClass, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
 
         Dim checkread As Boolean
         Dim indice As Integer
@@ -394,7 +395,7 @@ Partial Module CalibrationGridHelper
     ''' Bp1Count 8, indicevettoredati 2 and IndiceParametro 3, the address is byte_inizio + 20.
     ''' Either index being 0 skips the write.
     ''' </summary>
-    Public Sub WriteGridWord(ByVal index_device As Integer, ByRef objref As OggettoDescrittoreClassFromDatabase, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
+    Public Sub WriteGridWord(ByVal index_device As Integer, ByRef objref As OggettoDescrittoreClass, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
 
         Dim contatore_oggetti_ripetuti As Integer
         Dim valore_da_scrivere As Integer
@@ -423,7 +424,7 @@ Partial Module CalibrationGridHelper
     ''' Like WriteByteValue, but row 0 writes nothing. For any other row the address depends only on
     ''' IndiceParametro.
     ''' </summary>
-    Public Sub WriteByteIfRowSet(ByVal index_device As Integer, ByRef objref As OggettoDescrittoreClassFromDatabase, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
+    Public Sub WriteByteIfRowSet(ByVal index_device As Integer, ByRef objref As OggettoDescrittoreClass, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
 
         Dim indice As Integer
         Dim valore_da_scrivere As Byte
@@ -454,7 +455,7 @@ Partial Module CalibrationGridHelper
     ''' <summary>
     ''' Same layout and rules as WriteGridByte.
     ''' </summary>
-    Public Sub WriteGridByteZeroed(ByVal index_device As Integer, ByRef objref As OggettoDescrittoreClassFromDatabase, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
+    Public Sub WriteGridByteZeroed(ByVal index_device As Integer, ByRef objref As OggettoDescrittoreClass, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
 
         Dim start_byte As Integer
         Dim valore_da_scrivere As Byte
@@ -479,7 +480,7 @@ Partial Module CalibrationGridHelper
     ''' The Select has only Case Else, so every non-zero IndiceParametro writes. indicevettoredati
     ''' only picks the cell of the shown vector.
     ''' </summary>
-    Public Sub WriteByteByColumn(ByVal index_device As Integer, ByVal objref As OggettoDescrittoreClassFromDatabase, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
+    Public Sub WriteByteByColumn(ByVal index_device As Integer, ByVal objref As OggettoDescrittoreClass, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
 
         Dim indice As Integer
         Dim valore_da_scrivere As Byte
@@ -509,7 +510,7 @@ Partial Module CalibrationGridHelper
     ''' <summary>
     ''' Same layout and rules as WriteGridByte.
     ''' </summary>
-    Public Sub WriteGridByteSimple(ByVal index_device As Integer, ByRef objref As OggettoDescrittoreClassFromDatabase, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
+    Public Sub WriteGridByteSimple(ByVal index_device As Integer, ByRef objref As OggettoDescrittoreClass, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
 
         Dim start_byte As Integer
         Dim valore_da_scrivere As Byte
@@ -532,7 +533,7 @@ Partial Module CalibrationGridHelper
     ''' <summary>
     ''' Same layout and rules as WriteWordIfRowSelected.
     ''' </summary>
-    Public Sub WriteWordIfRowSet(ByVal index_device As Integer, ByRef objref As OggettoDescrittoreClassFromDatabase, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
+    Public Sub WriteWordIfRowSet(ByVal index_device As Integer, ByRef objref As OggettoDescrittoreClass, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
 
         Dim checkread As Boolean
         Dim indice As Integer
@@ -568,7 +569,7 @@ Partial Module CalibrationGridHelper
     ''' <summary>
     ''' Same layout and rules as WriteGridWord.
     ''' </summary>
-    Public Sub WriteGridWordSimple(ByVal index_device As Integer, ByRef objref As OggettoDescrittoreClassFromDatabase, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
+    Public Sub WriteGridWordSimple(ByVal index_device As Integer, ByRef objref As OggettoDescrittoreClass, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
 
         Dim contatore_oggetti_ripetuti As Integer
         Dim valore_da_scrivere As Integer
@@ -597,7 +598,7 @@ Partial Module CalibrationGridHelper
     ''' The layout is chosen by RangeCorrectionModeForEquiSpacedBP. Any mode other than 0 to 3
     ''' writes nothing.
     ''' </summary>
-    Public Sub WriteByteByRangeMode(ByVal index_device As Integer, ByVal objref As OggettoDescrittoreClassFromDatabase, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
+    Public Sub WriteByteByRangeMode(ByVal index_device As Integer, ByVal objref As OggettoDescrittoreClass, ByVal value As ULong, ByVal indicevettoredati As Integer, ByVal IndiceParametro As Integer)
 
         Dim indice As Integer
         Dim valore_da_scrivere As Byte

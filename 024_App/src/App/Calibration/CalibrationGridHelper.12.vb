@@ -1,6 +1,6 @@
 Option Strict Off
 Option Explicit On
-Imports GallaNor
+Imports CalneZa
 Imports AppState
 Imports AppState2
 Imports AppWindowState
@@ -18,7 +18,7 @@ Partial Module CalibrationGridHelper
     ''' tables first store the Bp1Count BP2-row entries, then the Bp1Count BP1-column entries, then
     ''' the cells. 3D tables add one extra leading byte before all of this.
     ''' </summary>
-    Public Sub WriteByteCellUnchecked(ByVal MyIndex As Integer, ByRef oggetto As OggettoDescrittoreClassFromDatabase, ByVal Value As ULong, ByVal BP1_index As Integer, ByVal BP2_index As Integer)
+    Public Sub WriteByteCellUnchecked(ByVal MyIndex As Integer, ByRef oggetto As OggettoDescrittoreClass, ByVal Value As ULong, ByVal BP1_index As Integer, ByVal BP2_index As Integer)
 
         Dim tmp_index As Int32
         Dim vArray(10) As Byte
@@ -144,7 +144,7 @@ Partial Module CalibrationGridHelper
     ''' Two-byte version for a table of two rows only. BP1 = 0 is the first row; any nonzero BP1
     ''' writes the same second row, which starts Bp1Count words further on.
     ''' </summary>
-    Public Sub WriteWordCellInCalibrationTable(ByVal MyIndex As Integer, ByRef oggetto As OggettoDescrittoreClassFromDatabase, ByVal Value As ULong, ByVal BP1_index As Integer, ByVal BP2_index As Integer)
+    Public Sub WriteWordCellInCalibrationTable(ByVal MyIndex As Integer, ByRef oggetto As OggettoDescrittoreClass, ByVal Value As ULong, ByVal BP1_index As Integer, ByVal BP2_index As Integer)
 
         Dim colonna As Int32
         Dim tmp_index As Int32
@@ -209,7 +209,7 @@ Partial Module CalibrationGridHelper
     ''' Two-byte counterpart of the byte writers for curves and 3D tables. It uses the same three
     ''' regions (BP2 row, BP1 column, cells) with every index counted in words.
     ''' </summary>
-    Public Sub WriteWordCellWithDeviceCheck(ByVal MyIndex As Integer, ByRef oggetto As OggettoDescrittoreClassFromDatabase, ByVal Value As ULong, ByVal BP1_index As Integer, ByVal BP2_index As Integer)
+    Public Sub WriteWordCellWithDeviceCheck(ByVal MyIndex As Integer, ByRef oggetto As OggettoDescrittoreClass, ByVal Value As ULong, ByVal BP1_index As Integer, ByVal BP2_index As Integer)
 
         Dim tmp_index As Int32
         Dim tmp_word As Int32
@@ -284,7 +284,7 @@ Partial Module CalibrationGridHelper
     ''' Single-byte version of the two-row table writer: BP1 = 0 is row one, any other BP1 is row
     ''' two at offset Bp1Count.
     ''' </summary>
-    Public Sub WriteByteCellInRow(ByVal MyIndex As Integer, ByRef oggetto As OggettoDescrittoreClassFromDatabase, ByVal Value As ULong, ByVal BP1_index As Integer, ByVal BP2_index As Integer)
+    Public Sub WriteByteCellInRow(ByVal MyIndex As Integer, ByRef oggetto As OggettoDescrittoreClass, ByVal Value As ULong, ByVal BP1_index As Integer, ByVal BP2_index As Integer)
 
         Dim colonna As Int32
         Dim tmp_index As Int32
@@ -331,7 +331,7 @@ Partial Module CalibrationGridHelper
     ''' Byte writer with the curve layout and no 3D leading byte; the offsets match the curve branch
     ''' of WriteByteCellUnchecked.
     ''' </summary>
-    Public Sub WriteByteCellByDimension(ByVal MyIndex As Integer, ByRef oggetto As OggettoDescrittoreClassFromDatabase, ByVal Value As ULong, ByVal BP1_index As Integer, ByVal BP2_index As Integer)
+    Public Sub WriteByteCellByDimension(ByVal MyIndex As Integer, ByRef oggetto As OggettoDescrittoreClass, ByVal Value As ULong, ByVal BP1_index As Integer, ByVal BP2_index As Integer)
 
         Dim tmp_index As Int32
         Dim tmp_byte As Byte

@@ -5,7 +5,7 @@ Imports CalibrationEditor
 Imports CalibrationFiles
 Imports CalibrationFileWriter
 Imports DescriptorReader
-Imports GallaNor
+Imports CalneZa
 Imports MessageDisplay
 
 Namespace App.Calibration
@@ -31,8 +31,8 @@ Namespace App.Calibration
             Dim XMLFileNameMemoryMap_W As String = ""
             Dim XMLFileName_W As String = ""
             Dim CSI_Read As String = ""
-            Dim tempAddress_XAAMMStartAddress As GallaNor.AddressS = New GallaNor.AddressS()
-            Dim tempAddress_VariableDescriptorCol As GallaNor.AddressS = New GallaNor.AddressS()
+            Dim tempAddress_XAAMMStartAddress As CalneZa.AddressS = New CalneZa.AddressS()
+            Dim tempAddress_VariableDescriptorCol As CalneZa.AddressS = New CalneZa.AddressS()
 
             Dim condizione_error_check As Boolean = False
 
@@ -85,11 +85,11 @@ Namespace App.Calibration
                 ' Check parameters in xml 
                 If CalibrationLoader.IsVersionCompatible(dt, False) Then ' PROGREL012316 
                     AddressRangeResolver.ResolveAddresses(ICT, dt, myflgcambiodev, NomeDevice, CalibrationGlobals.Calibrations(ICT).Device_selezionato_fullPathDeviceName) ' PROGREL020216
-                    Dim tmpindirizzostatinit As GallaNor.AddressS
+                    Dim tmpindirizzostatinit As CalneZa.AddressS
                     ' Only an online statica2 calibration continues. Any other type jumps to
                     ' Uscita with no message and no error flag. And evaluates both sides.
                     If (CalibrationEditorModule.IsOnline) And (CalibrationGlobals.Calibrations(ICT).BasicCalibrationInfo.TabelType = TabCalibEnum.statica2) Then
-                        tmpindirizzostatinit = New GallaNor.AddressS()
+                        tmpindirizzostatinit = New CalneZa.AddressS()
 
                         tmpindirizzostatinit = CalibrationGlobals.Calibrations(ICT).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(CalibrationEditorModule.IsOnline, NomeDevice, False, _
                                                                                                         True)
@@ -194,7 +194,7 @@ Namespace App.Calibration
                     ' Whether the offset applies depends on the first editable row, the CSI field
                     ' and whether a password is present. The descriptor address filled alongside
                     ' it is checked only when the result is True.
-                    CalibrationGlobals.Calibrations(ICT).Parola_richiesta = CalibrationGlobals.Calibrations(ICT).ECTCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(MemoryMapDataRowArray2_EditableArray(0), NomeDevice, GallaNor.EvneZa.ContenutoCampoStpp(CSI_Read), _
+                    CalibrationGlobals.Calibrations(ICT).Parola_richiesta = CalibrationGlobals.Calibrations(ICT).ECTCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(MemoryMapDataRowArray2_EditableArray(0), NomeDevice, CalneZa.EvneZa.ContenutoCampoStpp(CSI_Read), _
                                                                                    (tempPasswordField <> ""), tempAddress_VariableDescriptorCol)
 
 
@@ -366,8 +366,8 @@ Uscita:
             Dim esito As Boolean
             Dim CountingSizeInBytes As Integer
 
-            Dim tempAddress_XAAMMStartAddress As GallaNor.AddressS = New GallaNor.AddressS()
-            Dim tempAddress_VariableDescriptorCol As GallaNor.AddressS = New GallaNor.AddressS()
+            Dim tempAddress_XAAMMStartAddress As CalneZa.AddressS = New CalneZa.AddressS()
+            Dim tempAddress_VariableDescriptorCol As CalneZa.AddressS = New CalneZa.AddressS()
 
             esito = True '042416
 
@@ -404,7 +404,7 @@ Uscita:
             OwnLabNameString_W = ""
 
 
-            Dim varDESCR As New GallaNor.OggettoDescrittoreClassFromDatabase()
+            Dim varDESCR As New CalneZa.OggettoDescrittoreClass()
 
 
             If DescriptorLookup.TryReadDescriptor(dataset _
@@ -415,7 +415,7 @@ Uscita:
                     ' the name left empty.
                     Comm_IndirizzoDescrittoreCollVar = CULng(tempAddress_XAAMMStartAddress.ReadOnlyAddressValue + varDESCR.byte_inizio.QByte)
                 Catch ex As Exception
-                    GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                    CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                     Comm_IndirizzoDescrittoreCollVar = 0
                     CountingSizeInBytes = 0
                     esito = False
@@ -437,7 +437,7 @@ Uscita:
 
             If CountingSizeInBytes > 0 Then
                 esito = CalibrationGlobals.Calibrations(ICT).ECTCommObj.SCO_ReadSWNAmeString(CalibrationEditorModule.IsOnline, myDevice, Comm_IndirizzoDescrittoreCollVar, CountingSizeInBytes, OwnLabNameString_W)
-                GallaNor.BriraLix.IsolaPartiNomeTabella(OwnLabNameString_W, MemoryMapFileName_W, XMLFileNameMemoryMap_W, XMLFileName_W)
+                CalneZa.BriraLix.IsolaPartiNomeTabella(OwnLabNameString_W, MemoryMapFileName_W, XMLFileNameMemoryMap_W, XMLFileName_W)
                 'PROGREL061115
             Else 'allora siamo nello statico all/absolute ritorno una stringa default con l'indice della tabella
 
@@ -446,7 +446,7 @@ Uscita:
                 ' Counter 0 comes from the single-table path and becomes "1". Counter 3 gives "3".
                 If temp_table_index = 0 Then temp_table_index = 1 ' caso service data
                 OwnLabNameString_W = Trim(Str(temp_table_index))
-                GallaNor.BriraLix.IsolaPartiNomeTabella(OwnLabNameString_W, MemoryMapFileName_W, XMLFileNameMemoryMap_W, XMLFileName_W)
+                CalneZa.BriraLix.IsolaPartiNomeTabella(OwnLabNameString_W, MemoryMapFileName_W, XMLFileNameMemoryMap_W, XMLFileName_W)
 
             End If
 
@@ -473,8 +473,8 @@ UscitaLettura:
             Dim MemoryMapFileName_W As String = ""
             Dim XMLFileNameMemoryMap_W As String = ""
             Dim XMLFileName_W As String = ""
-            Dim tempAddress_VariableDescriptorCol As GallaNor.AddressS = New GallaNor.AddressS()
-            Dim tempAddress_XAAMMStartAddress As GallaNor.AddressS = New GallaNor.AddressS()
+            Dim tempAddress_VariableDescriptorCol As CalneZa.AddressS = New CalneZa.AddressS()
+            Dim tempAddress_XAAMMStartAddress As CalneZa.AddressS = New CalneZa.AddressS()
 
             Dim condizione_error_check As Boolean = False
 
@@ -521,9 +521,9 @@ UscitaLettura:
                 ' Check parameters in xml 
                 If CalibrationLoader.IsVersionCompatible(dt, False) Then ' PROGREL012316
                     AddressRangeResolver.ResolveAddresses(ICT, dt, myflgcambiodev, NomeDevice, CalibrationGlobals.Calibrations(ICT).Device_selezionato_fullPathDeviceName) ' PROGREL020216
-                    Dim tmpindirizzostatinit As GallaNor.AddressS
+                    Dim tmpindirizzostatinit As CalneZa.AddressS
                     If (CalibrationEditorModule.IsOnline) And (CalibrationGlobals.Calibrations(ICT).BasicCalibrationInfo.TabelType = TabCalibEnum.statica2) Then
-                        tmpindirizzostatinit = New GallaNor.AddressS()
+                        tmpindirizzostatinit = New CalneZa.AddressS()
 
                         tmpindirizzostatinit = CalibrationGlobals.Calibrations(ICT).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(CalibrationEditorModule.IsOnline, NomeDevice, False, _
                                                                                                         True)

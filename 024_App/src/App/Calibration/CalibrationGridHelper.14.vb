@@ -31,11 +31,11 @@ Partial Module CalibrationGridHelper
         Dim drUploadable As DataRow()
         Dim drEditable As DataRow()
         Dim drExportable As DataRow()
-        Dim lstAreas As List(Of GallaNor.EvneZa.CalibraType)
-        Dim oArea As GallaNor.EvneZa.CalibraType
+        Dim lstAreas As List(Of CalneZa.EvneZa.CalibraType)
+        Dim oArea As CalneZa.EvneZa.CalibraType
         Dim iAreasCount As Integer
         Dim iRow As Integer
-        Dim frmList As GallaNor.FrmListaStringhePlain
+        Dim frmList As CalneZa.FrmListaStringhePlain
         Dim bFileDialogOpen As Boolean
 
         ChooseCalibrationAddressRange = False
@@ -77,7 +77,7 @@ Partial Module CalibrationGridHelper
                 ReDim drExportable(-1)
                 AppState.CalibrationGlobals.Calibrations(deviceIndex).CalibECTDevicesXMLClassObj.RicavaInsiemi_download_upload_editable_exportable(drCalibrationType, calibrationType, drDownloadable, drUploadable, drEditable, drExportable)
 
-                lstAreas = New List(Of GallaNor.EvneZa.CalibraType)
+                lstAreas = New List(Of CalneZa.EvneZa.CalibraType)
                 Dim bInvalidArea As Boolean
 
                 bInvalidArea = False
@@ -86,7 +86,7 @@ Partial Module CalibrationGridHelper
                 Else
                     iAreasCount = 0
                     For iRow = 0 To drEditable.Length - 1
-                        Dim oStartAddress As GallaNor.AddressS
+                        Dim oStartAddress As CalneZa.AddressS
                         Dim ulMaxSize As ULong
 
                         oStartAddress = AppState.CalibrationGlobals.Calibrations(deviceIndex).ECTCommObj.Get_XA_AMMStartAddress(AppState2.CalibrationEditorModule.IsOnline, sAddressSource, drEditable(iRow), "SRecordStartAddress")
@@ -94,16 +94,16 @@ Partial Module CalibrationGridHelper
                         Dim sSRecordFillByte As String
                         Dim sRecordDesc As String
 
-                        sSRecordMaxSize = GallaNor.StringModule.StringaNonNull(drEditable(iRow), "SRecordMaxSize")
-                        sSRecordFillByte = GallaNor.StringModule.StringaNonNull(drEditable(iRow), "SRecordFill")
+                        sSRecordMaxSize = CalneZa.StringModule.StringaNonNull(drEditable(iRow), "SRecordMaxSize")
+                        sSRecordFillByte = CalneZa.StringModule.StringaNonNull(drEditable(iRow), "SRecordFill")
                         ' Str puts a leading space before positive numbers and Trim removes it.
                         ' Language 2 gives the column "DescL2".
-                        sRecordDesc = GallaNor.StringModule.StringaNonNull(drEditable(iRow), "DescL" & Trim(Str(AppState.CalibrationGlobals.LanguageId)))
+                        sRecordDesc = CalneZa.StringModule.StringaNonNull(drEditable(iRow), "DescL" & Trim(Str(AppState.CalibrationGlobals.LanguageId)))
                         ' An area needs a readable start address and non-empty size and fill text.
                         ' A missing value marks the whole set invalid.
                         If oStartAddress.IsOK() And sSRecordMaxSize <> "" And sSRecordFillByte <> "" Then
                             startAddress = oStartAddress.ReadOnlyAddressValue
-                            ulMaxSize = GallaNor.StringModule.ValTollerante_EsaDecSeparatori(sSRecordMaxSize)
+                            ulMaxSize = CalneZa.StringModule.ValTollerante_EsaDecSeparatori(sSRecordMaxSize)
                             If startAddress >= 0 And ulMaxSize > 0 Then
                                 If useMaxSize And ulMaxSize > 0 Then
                                     ' The end address is inclusive. Start 0x8000 with max size
@@ -112,7 +112,7 @@ Partial Module CalibrationGridHelper
                                     endAddress = startAddress + (ulMaxSize - 1) 'il fine area
                                     ' The ID is the 1-based row number, so both areas built from
                                     ' one row share the same ID.
-                                    oArea = New GallaNor.EvneZa.CalibraType With {.ID = iRow + 1, .Partenza = startAddress, .Arrivo = endAddress, .fbs = sSRecordFillByte, .source = Localization.LanguageStrings.GetLocalizedString("frmListaIndirizziAreaSrecord", "CALIBRATIONLIST_ADDRESSSOURCE_MAXSIZE", Nothing), .Description = sRecordDesc}
+                                    oArea = New CalneZa.EvneZa.CalibraType With {.ID = iRow + 1, .Partenza = startAddress, .Arrivo = endAddress, .fbs = sSRecordFillByte, .source = Localization.LanguageStrings.GetLocalizedString("frmListaIndirizziAreaSrecord", "CALIBRATIONLIST_ADDRESSSOURCE_MAXSIZE", Nothing), .Description = sRecordDesc}
                                     iAreasCount = iAreasCount + 1
                                     lstAreas.Add(oArea)
                                 End If
@@ -120,7 +120,7 @@ Partial Module CalibrationGridHelper
                                     ' The range covers just the descriptor at the area start. With
                                     ' 64 descriptor bytes, start 0x8000 gives end 0x803F.
                                     endAddress = startAddress + (AppState.CalibrationGlobals.Calibrations(deviceIndex).BasicCalibrationInfo.num_bytes_descrittore - 1) 'per poter leggere anche il descrittore
-                                    oArea = New GallaNor.EvneZa.CalibraType With {.ID = iRow + 1, .Partenza = startAddress, .Arrivo = endAddress, .fbs = sSRecordFillByte, .source = Localization.LanguageStrings.GetLocalizedString("frmListaIndirizziAreaSrecord", "CALIBRATIONLIST_ADDRESSSOURCE_DESCRIPTOR", Nothing), .Description = sRecordDesc}
+                                    oArea = New CalneZa.EvneZa.CalibraType With {.ID = iRow + 1, .Partenza = startAddress, .Arrivo = endAddress, .fbs = sSRecordFillByte, .source = Localization.LanguageStrings.GetLocalizedString("frmListaIndirizziAreaSrecord", "CALIBRATIONLIST_ADDRESSSOURCE_DESCRIPTOR", Nothing), .Description = sRecordDesc}
                                     iAreasCount = iAreasCount + 1
                                     lstAreas.Add(oArea)
                                 End If
@@ -144,23 +144,23 @@ Partial Module CalibrationGridHelper
                             endAddress = lstAreas.Item(0).Arrivo
                             ' The fill byte is kept as text in the area and converted only when it
                             ' is returned.
-                            fillByte = GallaNor.StringModule.ValTollerante_EsaDecSeparatori(lstAreas.Item(0).fbs)
+                            fillByte = CalneZa.StringModule.ValTollerante_EsaDecSeparatori(lstAreas.Item(0).fbs)
                             ChooseCalibrationAddressRange = True
                         Else
-                            frmList = New GallaNor.FrmListaStringhePlain
-                            Call GallaNor.EvneZa.Carico_lingua_form(CalibrationEditor.ApplicationModule.SettingsDataSet, AppState.CalibrationGlobals.LanguageCode, frmList, "frmListaStringhePlain", False)
+                            frmList = New CalneZa.FrmListaStringhePlain
+                            Call CalneZa.EvneZa.Carico_lingua_form(CalibrationEditor.ApplicationModule.SettingsDataSet, AppState.CalibrationGlobals.LanguageCode, frmList, "frmListaStringhePlain", False)
                             frmList.SearchVisible = False
                             frmList.My_MultiSelectFlag = False
                             frmList.My_RecordsCount = 0
                             frmList.My_Record = Nothing
                             frmList.My_List = New DataTable
                             frmList.My_Rowfilter = ""
-                            frmList.My_List.Columns.Add(GallaNor.CommonModuleAC.AggiungiCampo("ID", 3, Nothing))
-                            frmList.My_List.Columns.Add(GallaNor.CommonModuleAC.AggiungiCampo("Description", 10, Nothing))
-                            frmList.My_List.Columns.Add(GallaNor.CommonModuleAC.AggiungiCampo("Start", 10, Nothing))
-                            frmList.My_List.Columns.Add(GallaNor.CommonModuleAC.AggiungiCampo("End", 10, Nothing))
-                            frmList.My_List.Columns.Add(GallaNor.CommonModuleAC.AggiungiCampo("Source", 10, Nothing))
-                            frmList.My_List.Columns.Add(GallaNor.CommonModuleAC.AggiungiCampo("FillByte", 10, Nothing))
+                            frmList.My_List.Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("ID", 3, Nothing))
+                            frmList.My_List.Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("Description", 10, Nothing))
+                            frmList.My_List.Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("Start", 10, Nothing))
+                            frmList.My_List.Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("End", 10, Nothing))
+                            frmList.My_List.Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("Source", 10, Nothing))
+                            frmList.My_List.Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("FillByte", 10, Nothing))
                             frmList.Text = title
                             For iListRow As Integer = 0 To lstAreas.Count - 1
                                 Dim dRow As DataRow
@@ -212,9 +212,9 @@ Partial Module CalibrationGridHelper
                                 frmList.Dispose()
                             Else
                                 selectedId = Val(frmList.My_Record(0).Item("ID"))
-                                startAddress = GallaNor.StringModule.ValTollerante_EsaDecSeparatori(frmList.My_Record(0).Item("Start"))
-                                endAddress = GallaNor.StringModule.ValTollerante_EsaDecSeparatori(frmList.My_Record(0).Item("End"))
-                                fillByte = GallaNor.StringModule.ValTollerante_EsaDecSeparatori(frmList.My_Record(0).Item("FillByte"))
+                                startAddress = CalneZa.StringModule.ValTollerante_EsaDecSeparatori(frmList.My_Record(0).Item("Start"))
+                                endAddress = CalneZa.StringModule.ValTollerante_EsaDecSeparatori(frmList.My_Record(0).Item("End"))
+                                fillByte = CalneZa.StringModule.ValTollerante_EsaDecSeparatori(frmList.My_Record(0).Item("FillByte"))
                                 ChooseCalibrationAddressRange = True
                                 frmList.Dispose()
                             End If
@@ -236,14 +236,14 @@ Partial Module CalibrationGridHelper
     Public Function LoadCalibrationDescriptions(ByVal deviceIndex As Integer, ByRef tableNames As List(Of String)) As Boolean
         LoadCalibrationDescriptions = False
         Dim m_sTabellaMemoryMapConta As String
-        Dim m_oIndirizzoDatasetInizio As GallaNor.AddressS
+        Dim m_oIndirizzoDatasetInizio As CalneZa.AddressS
         Dim m_s1Based As String
         Dim m_sDestName As String
         Dim m_sStaticTablesNameDim As String
         Dim m_bCalibrationFromFile As Boolean
 
         m_sTabellaMemoryMapConta = ""
-        m_oIndirizzoDatasetInizio = New GallaNor.AddressS
+        m_oIndirizzoDatasetInizio = New CalneZa.AddressS
         m_s1Based = ""
         m_sDestName = ""
         m_sStaticTablesNameDim = ""
@@ -372,8 +372,8 @@ Partial Module CalibrationGridHelper
     ''' </summary>
     Public Function ReadCalibrationSetTableName(ByRef oDataSet As DataSet, ByVal drRowUploadable As DataRow, ByVal iDeviceIndex As Integer, ByVal sMemoryFileMap As String, ByRef s1Based As String, ByRef sDestName As String, ByRef sStaticTablesNameDim As String, ByRef sCalibrationSetTableName As String) As Boolean
         Dim m_dtFrom As DataTable
-        Dim m_oIndirizzoDataset As New GallaNor.AddressS
-        Dim m_oTabellaStatica As GallaNor.OggettoDescrittoreClassFromDatabase
+        Dim m_oIndirizzoDataset As New CalneZa.AddressS
+        Dim m_oTabellaStatica As CalneZa.OggettoDescrittoreClass
         Dim m_bNonTrovaTabella As Boolean
         Dim m_iLunghezzaStaticTableFromDb As Integer
 
@@ -384,7 +384,7 @@ Partial Module CalibrationGridHelper
         m_oIndirizzoDataset = AppState.CalibrationGlobals.Calibrations(iDeviceIndex).ECTCommObj.Get_XA_AMMStartAddress(AppState2.CalibrationEditorModule.IsOnline, sMemoryFileMap, drRowUploadable, "XA_AMMStartAddress")
         If m_oIndirizzoDataset.IsOK Then
             '    si tenta di rilevare la tabella statica 3 (imput/output monitor)
-            m_oTabellaStatica = New GallaNor.OggettoDescrittoreClassFromDatabase
+            m_oTabellaStatica = New CalneZa.OggettoDescrittoreClass
             If DescriptorReader.DescriptorLookup.GetDBTable(oDataSet, 3, iDeviceIndex, m_oIndirizzoDataset, m_oTabellaStatica, m_bNonTrovaTabella) Then
                 ' The name is read at the table start plus the table's byte offset. Base 0x1000
                 ' with offset 0x20 reads from 0x1020.
@@ -403,7 +403,7 @@ Partial Module CalibrationGridHelper
                 ' m_oTabellaStatica.byte_inizio.QByte = indirizzo partenza tabella statica.
                 If m_iLunghezzaStaticTableFromDb > 0 Then
                     ReadCalibrationSetTableName = AppState.CalibrationGlobals.Calibrations(iDeviceIndex).ECTCommObj.SCO_ReadSWNAmeString(AppState2.CalibrationEditorModule.IsOnline, sMemoryFileMap, m_oIndirizzoDataset.ReadOnlyAddressValue, m_iLunghezzaStaticTableFromDb, sCalibrationSetTableName) 'ONE BASED!!!
-                    Call GallaNor.BriraLix.IsolaPartiNomeTabella(sCalibrationSetTableName, s1Based, sDestName, sStaticTablesNameDim)
+                    Call CalneZa.BriraLix.IsolaPartiNomeTabella(sCalibrationSetTableName, s1Based, sDestName, sStaticTablesNameDim)
                 Else
                     ' A table with no length in the database falls back to set 1 and still counts
                     ' as success.
@@ -411,7 +411,7 @@ Partial Module CalibrationGridHelper
                     Dim iStaticTableIndex As Integer
                     iStaticTableIndex = 1
                     sCalibrationSetTableName = Trim(Str(iStaticTableIndex))
-                    Call GallaNor.BriraLix.IsolaPartiNomeTabella(sCalibrationSetTableName, s1Based, sDestName, sStaticTablesNameDim)
+                    Call CalneZa.BriraLix.IsolaPartiNomeTabella(sCalibrationSetTableName, s1Based, sDestName, sStaticTablesNameDim)
                 End If
             End If
         End If
@@ -426,7 +426,7 @@ Partial Module CalibrationGridHelper
         Dim m_i1Based As Integer
         m_i1Based = tableIndex
         sTableName = Trim(Str(m_i1Based))
-        GallaNor.BriraLix.IsolaPartiNomeTabella(sTableName, s1Based, sDestName, sStaticTablesNameDim)
+        CalneZa.BriraLix.IsolaPartiNomeTabella(sTableName, s1Based, sDestName, sStaticTablesNameDim)
         SplitNumberedTableName = True
     End Function
 

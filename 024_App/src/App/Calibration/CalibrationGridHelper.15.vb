@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 Imports AppState.CalibrationGlobals
 Imports AppState2
 Imports Calibration.Comparison
@@ -24,8 +24,8 @@ Partial Module CalibrationGridHelper
         Dim valore_scelto_convertito As Boolean
         Dim app_short As Short
         Dim int_index_lim_app As Integer
-        Dim Obj1 As OggettoDescrittoreClassFromDatabase
-        Dim Obj2 As OggettoDescrittoreClassFromDatabase
+        Dim Obj1 As OggettoDescrittoreClass
+        Dim Obj2 As OggettoDescrittoreClass
         Dim local_INF As Double
         Dim local_SUP As Double
         Dim valore_netto As Double

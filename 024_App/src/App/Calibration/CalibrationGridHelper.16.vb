@@ -114,7 +114,7 @@ Partial Module CalibrationGridHelper
                 ' For a 3D object the 3D breakpoint panel is shown and the first row of
                 ' LayOutVettore collapsed; Refresh redraws the layout at once.
                 If CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), _
-                GallaNor.OggettoDescrittoreClass).ThreeD_type Then
+                CalneZa.OggettoDescrittoreClass).ThreeD_type Then
                     SetBp3dPanel(e, True, "", "")
                     AppState.CalibrationGlobals.CalibrationMenus(e).LayOutVettore.RowStyles(0).Height = 0
                     AppState.CalibrationGlobals.CalibrationMenus(e).LayOutVettore.Refresh()
@@ -123,7 +123,7 @@ Partial Module CalibrationGridHelper
                 ' Animation is switched on only for non-3D objects and off for 3D ones, in both
                 ' cases only when extern_animation_referenceOK is set.
                 If Not CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), _
-                GallaNor.OggettoDescrittoreClass).ThreeD_type Then
+                CalneZa.OggettoDescrittoreClass).ThreeD_type Then
                     If AppState.CalibrationGlobals.Calibrations(e).extern_animation_referenceOK Then
                         SetAnimationActive(e, True)
                     End If
@@ -145,7 +145,7 @@ Partial Module CalibrationGridHelper
                 AppState.CalibrationGlobals.CalibrationMenus(e).SetToolbarItemVisibility(AppState.CalibrationGlobals.CalibrationMenus(e).ToolStripVettore.Items("BUTTON40"), False)
 
                 Dim breakpointType As Byte = CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), _
-                GallaNor.OggettoDescrittoreClass).tipoBP
+                CalneZa.OggettoDescrittoreClass).tipoBP
 
                 ' A tipoBP of 2 shows no chart buttons and leaves BUTTON03 as it is. Otherwise
                 ' tipondim 1 shows BUTTON11, tipondim 2 shows BUTTON13, BUTTON12 and BUTTON14, and
@@ -153,7 +153,7 @@ Partial Module CalibrationGridHelper
                 If breakpointType <> 2 Then
 
                     Select Case CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), _
-                    GallaNor.OggettoDescrittoreClass).tipondim
+                    CalneZa.OggettoDescrittoreClass).tipondim
                         Case 1
 
                             AppState.CalibrationGlobals.CalibrationMenus(e).SetToolbarItemVisibility(AppState.CalibrationGlobals.CalibrationMenus(e).ToolStripVettore.Items("BUTTON11"), True)
@@ -207,19 +207,19 @@ Partial Module CalibrationGridHelper
         If CalibrationEditor.ApplicationModule.ContentArray.UBound_vettore_default(1) >= e And _
         CalibrationEditor.ApplicationModule.ContentArray.UBound_vettore_visualizzato(1) >= e And _
         CalibrationEditor.ApplicationModule.ContentArray.UBound_vettore_default(2) >= CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), _
-        GallaNor.OggettoDescrittoreClass).Bp2Count And _
+        CalneZa.OggettoDescrittoreClass).Bp2Count And _
         CalibrationEditor.ApplicationModule.ContentArray.UBound_vettore_default(3) >= CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), _
-        GallaNor.OggettoDescrittoreClass).Bp1Count And _
+        CalneZa.OggettoDescrittoreClass).Bp1Count And _
         CalibrationEditor.ApplicationModule.ContentArray.UBound_vettore_visualizzato(2) >= CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), _
-        GallaNor.OggettoDescrittoreClass).Bp2Count And _
+        CalneZa.OggettoDescrittoreClass).Bp2Count And _
         CalibrationEditor.ApplicationModule.ContentArray.UBound_vettore_visualizzato(3) >= CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), _
-        GallaNor.OggettoDescrittoreClass).Bp1Count Then
+        CalneZa.OggettoDescrittoreClass).Bp1Count Then
 
             For o = 0 To CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), _
-            GallaNor.OggettoDescrittoreClass).Bp2Count
+            CalneZa.OggettoDescrittoreClass).Bp2Count
 
                 For s = 0 To CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), _
-                GallaNor.OggettoDescrittoreClass).Bp1Count
+                CalneZa.OggettoDescrittoreClass).Bp1Count
                     ' Cell (0,0) is never compared. Example: Bp2Count 3 and Bp1Count 2 give 4 by 3
                     ' = 12 cells, of which 11 are checked.
                     If o <> 0 Or s <> 0 Then
@@ -236,7 +236,7 @@ Partial Module CalibrationGridHelper
                 If AreVectorDimensionsValid = False Then Exit For
             Next
         Else
-            GallaNor.CommonModuleAC.SuperDebugPrint("dimensionamento non ancora eseguito")
+            CalneZa.CommonModuleAC.SuperDebugPrint("dimensionamento non ancora eseguito")
         End If
 
     End Function
@@ -302,7 +302,7 @@ Partial Module CalibrationGridHelper
                 ' when the descriptor count is 0. Example: editable 8, downloadable 5, descriptors
                 ' 12 gives 5; with descriptors 0 it gives 0. A DBNull in any of these cells makes
                 ' CType throw InvalidCastException.
-                s = GallaNor.MathModule.MinOfInt(CType( _
+                s = CalneZa.MathModule.MinOfInt(CType( _
                             AppState.CalibrationGlobals.Calibrations(e).CalibECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows(o)( _
                             "EditableMainCalibrationCount"), Integer), _
                             CType(AppState.CalibrationGlobals.Calibrations(e).CalibECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows(o)( _
@@ -320,7 +320,7 @@ Partial Module CalibrationGridHelper
                 Return s
 
             Case 3 'setup
-                s = GallaNor.MathModule.MinOfInt(CType( _
+                s = CalneZa.MathModule.MinOfInt(CType( _
                           AppState.CalibrationGlobals.Calibrations(e).CalibECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows(o)( _
                           "EditableSetupCalibrationCount"), Integer), _
                           CType( _
@@ -339,7 +339,7 @@ Partial Module CalibrationGridHelper
                 Return s
 
             Case 2 'learn
-                s = GallaNor.MathModule.MinOfInt(CType( _
+                s = CalneZa.MathModule.MinOfInt(CType( _
                           AppState.CalibrationGlobals.Calibrations(e).CalibECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows(o)( _
                           "EditableLearnCalibrationCount"), Integer), _
                           CType( _
@@ -382,7 +382,7 @@ Partial Module CalibrationGridHelper
 
             Case 1 'Main
 
-                Return GallaNor.MathModule.MinOfInt(CType( _
+                Return CalneZa.MathModule.MinOfInt(CType( _
                     AppState.CalibrationGlobals.Calibrations(e).CalibECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows(o)( _
                     "EditableMainCalibrationCount"), Integer), _
                     CType( _
@@ -391,7 +391,7 @@ Partial Module CalibrationGridHelper
 
             Case 3 'setup
 
-                Return GallaNor.MathModule.MinOfInt(CType( _
+                Return CalneZa.MathModule.MinOfInt(CType( _
                     AppState.CalibrationGlobals.Calibrations(e).CalibECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows(o)( _
                     "EditableSetupCalibrationCount"), Integer), _
                     CType( _
@@ -400,7 +400,7 @@ Partial Module CalibrationGridHelper
 
             Case 2 'learn
 
-                Return GallaNor.MathModule.MinOfInt(CType( _
+                Return CalneZa.MathModule.MinOfInt(CType( _
                    AppState.CalibrationGlobals.Calibrations(e).CalibECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows(o)( _
                     "EditableLearnCalibrationCount"), Integer), _
                     CType( _
@@ -441,7 +441,7 @@ Partial Module CalibrationGridHelper
 
 
         Dim s As Integer
-        Dim o As GallaNor.OggettoDescrittoreClassFromDatabase = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m)
+        Dim o As CalneZa.OggettoDescrittoreClass = AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m)
 
         Dim t As Integer
         Dim u As Integer
@@ -455,13 +455,13 @@ Partial Module CalibrationGridHelper
         ' z is the first n2 index. It is 1 when the axis is shared, the array has shared axes, is
         ' equispaced or has virtual breakpoints, so index 0 of that axis is skipped.
         If CType(o, _
-            GallaNor.OggettoDescrittoreClass).AsseCondiviso Or _
+            CalneZa.OggettoDescrittoreClass).AsseCondiviso Or _
                       CType(o, _
-                            GallaNor.OggettoDescrittoreClass).ArrayConAssiCondivisi Or _
+                            CalneZa.OggettoDescrittoreClass).ArrayConAssiCondivisi Or _
                             CType(o, _
-                            GallaNor.OggettoDescrittoreClass).Equispaziato Or _
+                            CalneZa.OggettoDescrittoreClass).Equispaziato Or _
                             CType(o, _
-                            GallaNor.OggettoDescrittoreClass).BpVirtuali Then
+                            CalneZa.OggettoDescrittoreClass).BpVirtuali Then
             z = 1
         End If
 
@@ -469,22 +469,22 @@ Partial Module CalibrationGridHelper
         ' firstBp1 does the same for n1, but AsseCondiviso is not among its conditions, and a
         ' one-dimensional table (tipondim 1) also starts at 1.
         If CType(o, _
-            GallaNor.OggettoDescrittoreClass).tipondim = 1 Or _
+            CalneZa.OggettoDescrittoreClass).tipondim = 1 Or _
         CType(o, _
-              GallaNor.OggettoDescrittoreClass).ArrayConAssiCondivisi Or _
+              CalneZa.OggettoDescrittoreClass).ArrayConAssiCondivisi Or _
               CType(o, _
-              GallaNor.OggettoDescrittoreClass).Equispaziato Or _
+              CalneZa.OggettoDescrittoreClass).Equispaziato Or _
                CType(o, _
-              GallaNor.OggettoDescrittoreClass).BpVirtuali Then
+              CalneZa.OggettoDescrittoreClass).BpVirtuali Then
             firstBp1 = 1
         End If
 
         For n1 As Integer = firstBp1 To CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), _
-            GallaNor.OggettoDescrittoreClass).Bp1Count
+            CalneZa.OggettoDescrittoreClass).Bp1Count
 
 
             For n2 As Integer = z To CType(AppState.CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), _
-            GallaNor.OggettoDescrittoreClass).Bp2Count
+            CalneZa.OggettoDescrittoreClass).Bp2Count
 
                 ' Cell (0,0) is never processed when both loops start at 0. Example: Bp1Count 2
                 ' and Bp2Count 3 give 3 by 4 = 12 positions with 11 processed; with both starts at

@@ -3,7 +3,8 @@ Option Explicit On
 
 
 Imports GallaNor
-Imports GallaNor.EvneZa
+Imports CalneZa
+Imports CalneZa.EvneZa
 Imports ECTSCLibrary2.LowClassLibraryAC
 Imports DorroLio
 Imports TalvaLor
@@ -39,7 +40,7 @@ Partial Module CalibrationGridHelper
         ' reload.
         If indice_dispositivo = 0 Then Exit Sub
 
-        Dim obj_item As OggettoDescrittoreClassFromDatabase = Nothing
+        Dim obj_item As OggettoDescrittoreClass = Nothing
         Dim tipo_oggetto As Integer
 
         Dim pdb_index As Integer
@@ -154,7 +155,7 @@ Partial Module CalibrationGridHelper
 
         Dim indice_di_periferica_da_editare_a_bit As Integer
         Dim indice_di_periferica_da_editare As Integer
-        Dim tmp_obj_descr As New OggettoDescrittoreClassFromDatabase
+        Dim tmp_obj_descr As New OggettoDescrittoreClass
 
         ' The same descriptor and indices are passed on to ShowChecksumLabels.
         LoadAndVerifyChecksum(IndiceFinCalibr, tmp_obj_descr, indice_di_periferica_da_editare_a_bit, indice_di_periferica_da_editare, False)
@@ -198,7 +199,7 @@ Partial Module CalibrationGridHelper
         ' The index is recorded before the type check, so it is kept even when no cell is entered.
         Calibrations(IndiceFinCalibr).indice_ultimo_oggetto_selezionato = IndiceOggetto
 
-        Select Case CType(Calibrations(IndiceFinCalibr).OGGETTI_ARRAY(IndiceOggetto), GallaNor.OggettoDescrittoreClass).tipo
+        Select Case CType(Calibrations(IndiceFinCalibr).OGGETTI_ARRAY(IndiceOggetto), CalneZa.OggettoDescrittoreClass).tipo
             ' For these types, a cell is entered only from a grid enter-cell event and only when
             ' the calibration is not read-only.
             Case 1, 6, 9, 12, 13, 14, 15, 16, 17, 18, 19, 20, 22, 23, 24, 25, 26, 27, 28, 29, 30
@@ -244,12 +245,12 @@ Partial Module CalibrationGridHelper
         CalibrationMenus(IndiceFinCalibr).GridExpandableSplitter.Visible = False
         CalibrationMenus(IndiceFinCalibr).EditOptions.Visible = False
 
-        If CType(Calibrations(IndiceFinCalibr).OGGETTI_ARRAY(indice_oggetto), GallaNor.OggettoDescrittoreClass).AsseCondiviso Then
+        If CType(Calibrations(IndiceFinCalibr).OGGETTI_ARRAY(indice_oggetto), CalneZa.OggettoDescrittoreClass).AsseCondiviso Then
             CalibrationMenus(IndiceFinCalibr).GridExpandableSplitter.Visible = False
             CalibrationMenus(IndiceFinCalibr).EditOptions.Visible = False
 
         Else
-            Select Case CType(Calibrations(IndiceFinCalibr).OGGETTI_ARRAY(indice_oggetto), GallaNor.OggettoDescrittoreClass).tipo
+            Select Case CType(Calibrations(IndiceFinCalibr).OGGETTI_ARRAY(indice_oggetto), CalneZa.OggettoDescrittoreClass).tipo
                 Case 2, 3, 4, 5, 7, 8, 60, 61, 62, 63, 64, 65, 67, 68, 72, 73, 74, 75
                     If IsEditingBPs(IndiceFinCalibr) = True Then
                         CalibrationMenus(IndiceFinCalibr).GridExpandableSplitter.Visible = False

@@ -1,5 +1,5 @@
-Imports GallaNor.FormAndControlModule
-Imports GallaNor
+Imports CalneZa.FormAndControlModule
+Imports CalneZa
 Imports DorroLio
 Imports RemotableChartValueGetSetStartStop
 Imports RemotableChartValueGetSetInterface
@@ -137,7 +137,7 @@ Partial Module CalibrationGridHelper
 
                     ' 24/07/2012
                     ' mettiamola qua..rimaneva deselezionato il valore di default nel combobox
-                    Dim t As New GallaNor.OggettoDescrittoreClassFromDatabase
+                    Dim t As New CalneZa.OggettoDescrittoreClass
                     LoadAndVerifyChecksum(calIndex, t, tpg, ptpidx, False)
                     ' in entrambi i casi, sono single tabel  o bin search, è indifferente, ho messaggio di warning aggiuntivo perchè la grid è pro rata
                     ShowChecksumLabels(calIndex, t, tpg, ptpidx)

@@ -1,5 +1,5 @@
 Imports AppState
-Imports GallaNor
+Imports CalneZa
 
 Namespace App.Calibration
 Partial Module CalibrationGridHelper
@@ -454,7 +454,7 @@ Partial Module CalibrationGridHelper
                                 Call CalibrationFiles.CalibrationLoader.SetInputsReadOnly(num_oggetto)
 
 
-                                Dim tabella As New GallaNor.OggettoDescrittoreClassFromDatabase
+                                Dim tabella As New CalneZa.OggettoDescrittoreClass
                                 Dim ind_tabella As Integer
                                 Dim ind_oggettointabella As Integer
 

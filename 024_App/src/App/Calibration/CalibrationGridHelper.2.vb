@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 
 Namespace App.Calibration
 Partial Module CalibrationGridHelper
@@ -353,7 +353,7 @@ Partial Module CalibrationGridHelper
     ''' Returns the scaled range and the per-count step for a parameter of numero_di_bytes bytes.
     ''' rig is only read here.
     ''' </summary>
-    Public Sub ComputeScaleRange(ByRef rig As RigaClassFromDatabase, ByRef maxVal As Double, ByRef minVal As Double, ByRef StepVal As Double, ByVal padded As Boolean, ByVal signed As Boolean, ByVal numero_di_bytes As Byte)
+    Public Sub ComputeScaleRange(ByRef rig As RigaClass, ByRef maxVal As Double, ByRef minVal As Double, ByRef StepVal As Double, ByVal padded As Boolean, ByVal signed As Boolean, ByVal numero_di_bytes As Byte)
         Dim ValMax As Double
         Dim ValMin As Double
         Dim ValMin_FILE As ULong
@@ -377,7 +377,7 @@ Partial Module CalibrationGridHelper
     ''' Produces a name no longer than Lung_descr. It prompts the user, or, when copy is True,
     ''' truncates uuid_copy without prompting. The result is written back into uuid_selezionato.
     ''' </summary>
-    Public Sub FitNameToLength(ByRef uuid_selezionato As String, ByVal DisplayIdentifierOggetto As String, ByVal oggetto_descrittore As OggettoDescrittoreClassFromDatabase, ByVal row As RigaClass, ByVal Lung_descr As Integer, ByRef replacedunique As Boolean, Optional ByVal copy As Boolean = False, Optional ByVal uuid_copy As String = "")
+    Public Sub FitNameToLength(ByRef uuid_selezionato As String, ByVal DisplayIdentifierOggetto As String, ByVal oggetto_descrittore As OggettoDescrittoreClass, ByVal row As RigaClass, ByVal Lung_descr As Integer, ByRef replacedunique As Boolean, Optional ByVal copy As Boolean = False, Optional ByVal uuid_copy As String = "")
 
 
         Dim uniqueIdentifier As String = ""

@@ -1,5 +1,5 @@
 Imports System.IO
-Imports GallaNor
+Imports CalneZa
 
 Namespace App.Calibration
     Partial Module CalibrationGridHelper
@@ -73,7 +73,7 @@ Namespace App.Calibration
             ' Su OpenTable, normale e Reloading. Le disabilitazioni devono comprendere il caso IlegalNameAndDate.
             If (AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).HaOggettoNomeEdata And AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).IllegalNameAndDateField) Then
                 AppState.CalibrationGlobals.CalibrationMenus(IndiceDispositivo).IllegalName.Visible = True
-                AppState.CalibrationGlobals.CalibrationMenus(IndiceDispositivo).ToolTipManager().SetToolTip(AppState.CalibrationGlobals.CalibrationMenus(IndiceDispositivo).IllegalName, (GallaNor.FormAndControlModule.Gestione_ToolTip(CalibrationEditor.ApplicationModule.SettingsDataSet, CalibrationEditor.ApplicationModule.CalibrationDataSet, AppState.CalibrationGlobals.LanguageCode, "ILLEGALNAMEANDDATEFIELDCONTENT")))
+                AppState.CalibrationGlobals.CalibrationMenus(IndiceDispositivo).ToolTipManager().SetToolTip(AppState.CalibrationGlobals.CalibrationMenus(IndiceDispositivo).IllegalName, (CalneZa.FormAndControlModule.Gestione_ToolTip(CalibrationEditor.ApplicationModule.SettingsDataSet, CalibrationEditor.ApplicationModule.CalibrationDataSet, AppState.CalibrationGlobals.LanguageCode, "ILLEGALNAMEANDDATEFIELDCONTENT")))
                 AppState.CalibrationGlobals.CalibrationMenus(IndiceDispositivo).NOME_LABEL.Text = ""
                 AppState.CalibrationGlobals.CalibrationMenus(IndiceDispositivo).DATA_LABEL.Text = ""
             Else
@@ -153,7 +153,7 @@ Namespace App.Calibration
                     DictionaryOfCalibrationValues = New Dictionary(Of String, CalibrationValueStructureAndContent)
 
                     ' Memorizza i Valori delle Formule emerse nel .DDT
-                    GallaNor.EvneZa.RicavaVariabiliFormule(ds, DictionaryOfCalibrationValues, AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).nome_descrittore)
+                    CalneZa.EvneZa.RicavaVariabiliFormule(ds, DictionaryOfCalibrationValues, AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).nome_descrittore)
 
                 End If
             End If

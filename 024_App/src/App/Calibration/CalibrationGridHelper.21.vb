@@ -1,5 +1,5 @@
 Imports AppState.CalibrationGlobals
-Imports GallaNor
+Imports CalneZa
 
 Namespace App.Calibration
 Partial Module CalibrationGridHelper

@@ -1,8 +1,8 @@
 Imports TalvaLor.CommonModule
 Imports System.Math
 Imports System.Windows
-Imports GallaNor
-Imports GallaNor.CommonModuleAC
+Imports CalneZa
+Imports CalneZa.CommonModuleAC
 Imports TalvaLor
 Imports DevComponents.TreeGX
 Imports System.Linq.Expressions
@@ -29,8 +29,8 @@ Partial Module CalibrationGridHelper
 		Dim usa_flag_condivisa As Boolean
 		Dim esitoConfronto As Boolean
 		Dim datox As Integer
-		Dim BpShared As OggettoDescrittoreClassFromDatabase
-		Dim LibDesc As OggettoDescrittoreClassFromDatabase
+		Dim BpShared As OggettoDescrittoreClass
+		Dim LibDesc As OggettoDescrittoreClass
 
 		usa_flag_condivisa = True
 

@@ -1,5 +1,5 @@
 Imports AppState
-Imports GallaNor
+Imports CalneZa
 
 Namespace App.Calibration
   Partial Module CalibrationGridHelper
@@ -23,7 +23,7 @@ Namespace App.Calibration
 
       Dim risultato As Boolean
 
-      Dim myOggetto As OggettoDescrittoreClassFromDatabase
+      Dim myOggetto As OggettoDescrittoreClass
       Dim toolbarItem As ToolStripItem
 
 

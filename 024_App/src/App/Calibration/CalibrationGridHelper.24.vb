@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 Imports AppState
 Imports CalibrationEditor
 
@@ -24,8 +24,8 @@ Partial Module CalibrationGridHelper
         Dim tmp_long As ULong
 
         Dim UtilizzareValoriTemp As Boolean = True
-        Dim oggetto_link As OggettoDescrittoreClassFromDatabase
-        Dim oggetto_locale As OggettoDescrittoreClassFromDatabase
+        Dim oggetto_link As OggettoDescrittoreClass
+        Dim oggetto_locale As OggettoDescrittoreClass
         Dim tmp_str As String
 
         CalibrationGlobals.CalibrationMenus(idx_campo).Grid_Filter.ProtonicReversal = (CalibrationGlobals.RowCount = 1)
@@ -296,8 +296,8 @@ Partial Module CalibrationGridHelper
 
         Dim UtilizzareValoriTemp As Boolean = True
 
-        Dim oggetto_link As OggettoDescrittoreClassFromDatabase
-        Dim oggetto_locale As OggettoDescrittoreClassFromDatabase
+        Dim oggetto_link As OggettoDescrittoreClass
+        Dim oggetto_locale As OggettoDescrittoreClass
         Dim tmp_str As String
 
         CalibrationGlobals.CalibrationMenus(idx_campo).Grid_Filter.ProtonicReversal = (CalibrationGlobals.RowCount = 1)

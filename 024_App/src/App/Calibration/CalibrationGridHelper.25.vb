@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 
 Namespace App.Calibration
     Partial Module CalibrationGridHelper
@@ -30,7 +30,7 @@ Namespace App.Calibration
             Dim stepValue As Double
             Dim highlightFlag As Boolean
             Dim factoryName As String
-            Dim descriptor As OggettoDescrittoreClassFromDatabase = AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex)
+            Dim descriptor As OggettoDescrittoreClass = AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex)
             ' The breakpoint count is set before any cell is written, because every later call
             ' addresses columns 1 to Bp1Count.
             SetBreakpointCount(calIndex, 1, DirectCast(descriptor, OggettoDescrittoreClass).Bp1Count, DirectCast(descriptor.riga(2), RigaClass).Format)

@@ -1,13 +1,13 @@
-Imports GallaNor.CommonModuleAC
+Imports CalneZa.CommonModuleAC
 Imports GallaNor.ConvStr
 Imports GallaNor.UnitaDiMisuraModuleAC
 Imports GallaNor.ECTUtil
 Imports GallaNor.MathGeneralModule
-Imports GallaNor.ECTConst
-Imports GallaNor.FormAndControlModule
+Imports CalneZa.ECTConst
+Imports CalneZa.FormAndControlModule
 Imports DorroLio.SqlDbReadValue
 Imports DorroLio
-Imports GallaNor
+Imports CalneZa
 Imports TalvaLor
 Imports AppState.CalibrationGlobals
 
@@ -66,9 +66,9 @@ Partial Module CalibrationGridHelper
             End If
         End If
 
-        Dim oggetto_X_Asse As OggettoDescrittoreClassFromDatabase
-        Dim oggetto_Y_Asse As OggettoDescrittoreClassFromDatabase
-        Dim oggetto_principale As OggettoDescrittoreClassFromDatabase
+        Dim oggetto_X_Asse As OggettoDescrittoreClass
+        Dim oggetto_Y_Asse As OggettoDescrittoreClass
+        Dim oggetto_principale As OggettoDescrittoreClass
         oggetto_X_Asse = Calibrations(Indice).OGGETTI_ARRAY(CType(Calibrations(Indice).OGGETTI_ARRAY(indice_oggetto), OggettoDescrittoreClass).Bp1SharedAxes_Index)
         oggetto_Y_Asse = Calibrations(Indice).OGGETTI_ARRAY(CType(Calibrations(Indice).OGGETTI_ARRAY(indice_oggetto), OggettoDescrittoreClass).Bp2SharedAxes_Index)
         oggetto_principale = Calibrations(Indice).OGGETTI_ARRAY(indice_oggetto)

@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 
 Namespace App.Calibration
     Partial Module CalibrationGridHelper
@@ -49,7 +49,7 @@ Namespace App.Calibration
                 AppState.CalibrationGlobals.CalibrationMenus(i).LayOutVettore.RowStyles(0).Height = 0.0F
                 AppState.CalibrationGlobals.CalibrationMenus(i).LayOutVettore.Refresh()
                 ' GPaneltop is held in twips and is converted to pixels for the control position.
-                AppState.CalibrationGlobals.CalibrationMenus(i).Grid_Filter.Top = GallaNor.FormAndControlModule.TwipsToPixelsY(AppState.CalibrationGlobals.CalibrationMenus(i), AppState.CalibrationGlobals.Calibrations(i).GPaneltop)
+                AppState.CalibrationGlobals.CalibrationMenus(i).Grid_Filter.Top = CalneZa.FormAndControlModule.TwipsToPixelsY(AppState.CalibrationGlobals.CalibrationMenus(i), AppState.CalibrationGlobals.Calibrations(i).GPaneltop)
 
                 '----------------------------------------------------------
                 'Carica riga laterale con bp1
@@ -62,7 +62,7 @@ Namespace App.Calibration
                         ' table still loads, with zeros, instead of aborting the whole grid.
                         rgVal = AppState.CalibrationGlobals.Calibrations(i).Tabella_array_0based(.byte_inizio.QByte + ind_bp1 + Vettore_Values_pos0based)
                     Catch ex As Exception
-                        GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                        CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                         rgVal = 0UL
                     End Try
 
@@ -92,7 +92,7 @@ Namespace App.Calibration
                     Try
                         rgVal = AppState.CalibrationGlobals.Calibrations(i).Tabella_array_0based(.byte_inizio.QByte + ind_bp2 + Vettore_Values_pos0based)
                     Catch ex As Exception
-                        GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                        CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                         rgVal = 0UL
                     End Try
 
@@ -121,7 +121,7 @@ Namespace App.Calibration
                         Try
                             rgVal = AppState.CalibrationGlobals.Calibrations(i).Tabella_array_0based(ind0)
                         Catch ex As Exception
-                            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                             rgVal = 0UL
                         End Try
 
@@ -135,7 +135,7 @@ Namespace App.Calibration
                 Next
                 '----------------------------------------------------------
                 'scrive i nomi degli assi come titolo nella prima casella
-                AppState.CalibrationGlobals.CalibrationMenus(i).Grid_Filter.SetFilteredCellBackColor(0, 0, GallaNor.ECTConst.COLORE_VALORI)
+                AppState.CalibrationGlobals.CalibrationMenus(i).Grid_Filter.SetFilteredCellBackColor(0, 0, CalneZa.ECTConst.COLORE_VALORI)
                 ' ProtonicReversal was set on entry from ColumnCount = 1, and it decides which
                 ' axis name is written first in the title cell.
                 If AppState.CalibrationGlobals.CalibrationMenus(i).Grid_Filter.ProtonicReversal Then
@@ -149,15 +149,15 @@ Namespace App.Calibration
                 For bp1 = 1 To .Bp1Count
                     ' The header loops start at 1, so cell (0,0) keeps the COLORE_VALORI given to
                     ' the title.
-                    AppState.CalibrationGlobals.CalibrationMenus(i).Grid_Filter.SetFilteredCellBackColor(0, bp1, GallaNor.ECTConst.COLORE_INTESTAZIONI)
+                    AppState.CalibrationGlobals.CalibrationMenus(i).Grid_Filter.SetFilteredCellBackColor(0, bp1, CalneZa.ECTConst.COLORE_INTESTAZIONI)
                 Next
                 For bp2 = 1 To .Bp2Count
-                    AppState.CalibrationGlobals.CalibrationMenus(i).Grid_Filter.SetFilteredCellBackColor(bp2, 0, GallaNor.ECTConst.COLORE_INTESTAZIONI)
+                    AppState.CalibrationGlobals.CalibrationMenus(i).Grid_Filter.SetFilteredCellBackColor(bp2, 0, CalneZa.ECTConst.COLORE_INTESTAZIONI)
                 Next
                 ' colori celle valori
                 For bp2 = 1 To .Bp2Count
                     For bp1 = 1 To .Bp1Count
-                        AppState.CalibrationGlobals.CalibrationMenus(i).Grid_Filter.SetFilteredCellBackColor(bp2, bp1, GallaNor.ECTConst.COLORE_VALORI)
+                        AppState.CalibrationGlobals.CalibrationMenus(i).Grid_Filter.SetFilteredCellBackColor(bp2, bp1, CalneZa.ECTConst.COLORE_VALORI)
                     Next
                 Next
 
@@ -229,7 +229,7 @@ Namespace App.Calibration
             AppState.CalibrationGlobals.Calibrations(i).LastDatoX_Grid(2) = ""
 
             ' This matches the background already given to the title cell (0,0).
-            CalibrationEditor.ApplicationModule.VectorView.Vettore_colori(i, 0, 0) = GallaNor.ECTConst.COLORE_VALORI
+            CalibrationEditor.ApplicationModule.VectorView.Vettore_colori(i, 0, 0) = CalneZa.ECTConst.COLORE_VALORI
             ' With KEEP_SETUP_VARS True, the pre-confirm memo and the toolbar state are left as
             ' they were.
             If Not KEEP_SETUP_VARS Then

@@ -45,11 +45,11 @@ Partial Module CalibrationGridHelper
             End If
 
             ' First axis: its Bp1Count entries go into row 0, starting at column 1.
-            Dim LastOggetto As GallaNor.OggettoDescrittoreClassFromDatabase = AppState.CalibrationGlobals.Calibrations(OggettoIndex).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(OggettoIndex).OGGETTI_ARRAY(Ind).Bp1SharedAxes_Index)
+            Dim LastOggetto As CalneZa.OggettoDescrittoreClass = AppState.CalibrationGlobals.Calibrations(OggettoIndex).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(OggettoIndex).OGGETTI_ARRAY(Ind).Bp1SharedAxes_Index)
             ' Second axis: its Bp1Count entries go into column 0, starting at row 1.
-            Dim LastOggetto_asse_DX As GallaNor.OggettoDescrittoreClassFromDatabase = AppState.CalibrationGlobals.Calibrations(OggettoIndex).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(OggettoIndex).OGGETTI_ARRAY(Ind).Bp2SharedAxes_Index)
+            Dim LastOggetto_asse_DX As CalneZa.OggettoDescrittoreClass = AppState.CalibrationGlobals.Calibrations(OggettoIndex).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(OggettoIndex).OGGETTI_ARRAY(Ind).Bp2SharedAxes_Index)
 
-            Dim tempo As GallaNor.OggettoDescrittoreClassFromDatabase
+            Dim tempo As CalneZa.OggettoDescrittoreClass
 
 
             tempo = AppState.CalibrationGlobals.Calibrations(OggettoIndex).OGGETTI_ARRAY(Ind)
@@ -141,7 +141,7 @@ Partial Module CalibrationGridHelper
                         ' value of 0, so one bad descriptor does not stop the grid from loading.
                         xxx = AppState.CalibrationGlobals.Calibrations(OggettoIndex).Tabella_array_0based(i)
                     Catch ex As Exception
-                        Call GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                        Call CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                         xxx = 0
                     End Try
 
@@ -157,7 +157,7 @@ Partial Module CalibrationGridHelper
             Next
 
 
-            AppState.CalibrationGlobals.CalibrationMenus(OggettoIndex).Grid_Filter.SetFilteredCellBackColor(0, 0, GallaNor.ECTConst.COLORE_VALORI)
+            AppState.CalibrationGlobals.CalibrationMenus(OggettoIndex).Grid_Filter.SetFilteredCellBackColor(0, 0, CalneZa.ECTConst.COLORE_VALORI)
 
             If AppState.CalibrationGlobals.CalibrationMenus(OggettoIndex).Grid_Filter.ProtonicReversal Then
                 ' Row axis name first when reversed, column axis name first otherwise.
@@ -172,18 +172,18 @@ Partial Module CalibrationGridHelper
 
             For LoopIntestazione = 1 To tempo.Bp1Count
 
-                AppState.CalibrationGlobals.CalibrationMenus(OggettoIndex).Grid_Filter.SetFilteredCellBackColor(0, LoopIntestazione, GallaNor.ECTConst.COLORE_INTESTAZIONI)
+                AppState.CalibrationGlobals.CalibrationMenus(OggettoIndex).Grid_Filter.SetFilteredCellBackColor(0, LoopIntestazione, CalneZa.ECTConst.COLORE_INTESTAZIONI)
 
             Next
 
             For LoopIntestazione = 1 To tempo.Bp2Count
-                AppState.CalibrationGlobals.CalibrationMenus(OggettoIndex).Grid_Filter.SetFilteredCellBackColor(LoopIntestazione, 0, GallaNor.ECTConst.COLORE_INTESTAZIONI)
+                AppState.CalibrationGlobals.CalibrationMenus(OggettoIndex).Grid_Filter.SetFilteredCellBackColor(LoopIntestazione, 0, CalneZa.ECTConst.COLORE_INTESTAZIONI)
             Next
 
 
             For b1 As Integer = 1 To tempo.Bp2Count
                 For b2 As Integer = 1 To tempo.Bp1Count
-                    AppState.CalibrationGlobals.CalibrationMenus(OggettoIndex).Grid_Filter.SetFilteredCellBackColor(b1, b2, GallaNor.ECTConst.COLORE_VALORI)
+                    AppState.CalibrationGlobals.CalibrationMenus(OggettoIndex).Grid_Filter.SetFilteredCellBackColor(b1, b2, CalneZa.ECTConst.COLORE_VALORI)
                 Next
             Next
 
@@ -298,7 +298,7 @@ Partial Module CalibrationGridHelper
 
             '--------------------------------------------------------------------------------
             'IMPOSTAZIONE COLORE SEGNALE TABELLA MODIFICATA
-            CalibrationEditor.ApplicationModule.ContentArray.Vettore_colori(OggettoIndex, 0, 0) = GallaNor.ECTConst.COLORE_VALORI
+            CalibrationEditor.ApplicationModule.ContentArray.Vettore_colori(OggettoIndex, 0, 0) = CalneZa.ECTConst.COLORE_VALORI
 
             '--------------------------------------------------------------------------------
 

@@ -1,8 +1,8 @@
-Imports GallaNor
+Imports CalneZa
 Imports TalvaLor
 Imports DorroLio
-Imports GallaNor.RigaClass
-Imports GallaNor.OggettoDescrittoreClass
+Imports CalneZa.RigaClass
+Imports CalneZa.OggettoDescrittoreClass
 
 Namespace App.Calibration
 Partial Module CalibrationGridHelper
@@ -19,7 +19,7 @@ Partial Module CalibrationGridHelper
         Dim CELLA_valore_double As Double
         Dim array_index As Integer
         Dim curr_Bp2 As Integer
-        Dim ogg As OggettoDescrittoreClassFromDatabase
+        Dim ogg As OggettoDescrittoreClass
         Dim FiltroModificati As Boolean
         Dim OldShowFiltered As Boolean
 

@@ -1,7 +1,8 @@
 Imports GallaNor
-Imports GallaNor.StringModule
-Imports GallaNor.MathModule
-Imports GallaNor.CommonModuleAC
+Imports CalneZa
+Imports CalneZa.StringModule
+Imports CalneZa.MathModule
+Imports CalneZa.CommonModuleAC
 Imports Localization
 Imports AppState
 Imports InputDialogs
@@ -17,7 +18,7 @@ Partial Module CalibrationGridHelper
     ''' entry leaves the value unchanged and PressedCancel False.
     ''' </summary>
     Public Sub PromptForIntegerValue(ByVal form_apparente As Control, ByRef valore_modificato As Double, ByVal Parametro_Aggiuntivo As String, ByVal NOME As String, _
-                                     ByVal ODE As OggettoDescrittoreClassFromDatabase, ByVal Valore_Originale As String, ByVal UnitaDiMisura As String, ByVal FormatoVisualizzazione As String, _
+                                     ByVal ODE As OggettoDescrittoreClass, ByVal Valore_Originale As String, ByVal UnitaDiMisura As String, ByVal FormatoVisualizzazione As String, _
                                      ByVal converter As ScaleConverter, ByVal minimo As Double, ByVal massimo As Double, ByVal SignedNumberStyleBinaryZero As Boolean, ByRef PressedCancel As Boolean, _
                                      Optional ByVal EnableSimulationMode As Boolean = False, Optional ByVal SimValue As String = "")
 
@@ -155,7 +156,7 @@ Partial Module CalibrationGridHelper
     ''' There is no extra text parameter. An empty entry counts as a cancel here.
     ''' </summary>
     Public Sub PromptForBitField(ByVal form_apparente As Control, ByRef valore_modificato As Double, ByVal pos As Byte, ByVal nome As String, _
-                                 ByVal ode As OggettoDescrittoreClassFromDatabase, ByVal Valore_Originale As String, ByVal UnitaDiMisura As String, ByVal FormatoVisualizzazione As String, _
+                                 ByVal ode As OggettoDescrittoreClass, ByVal Valore_Originale As String, ByVal UnitaDiMisura As String, ByVal FormatoVisualizzazione As String, _
                                  ByVal converter As ScaleConverter, ByVal minimo As Double, ByVal massimo As Double, ByVal SignedNumberStyleBinaryZero As Boolean, _
                                  ByRef Pressed_Cancel_flag As Boolean, Optional ByVal EnableSimulationMode As Boolean = False, Optional ByVal SimValue As String = "")
 
@@ -289,7 +290,7 @@ Partial Module CalibrationGridHelper
     ''' entry counts as a cancel.
     ''' </summary>
     Public Sub PromptForByteValue(ByVal form_apparente As Control, ByRef valore_modificato As Double, ByVal Parametro_Aggiuntivo As String, ByVal nome As String, _
-                                  ByVal ode As OggettoDescrittoreClassFromDatabase, ByVal Valore_Originale As String, ByVal UnitaDiMisura As String, ByVal FormatoVisualizzazione As String, _
+                                  ByVal ode As OggettoDescrittoreClass, ByVal Valore_Originale As String, ByVal UnitaDiMisura As String, ByVal FormatoVisualizzazione As String, _
                                   ByVal converter As ScaleConverter, ByVal minimo As Double, ByVal massimo As Double, ByVal SignedNumberStyleBinaryZero As Boolean, _
                                   ByRef Pressed_Cancel_flag As Boolean, Optional ByVal EnableSimulationMode As Boolean = False, Optional ByVal SimValue As String = "")
 
@@ -408,7 +409,7 @@ Partial Module CalibrationGridHelper
     ''' any value between the limits is returned as parsed. An empty entry counts as a cancel.
     ''' </summary>
     Public Sub PromptForRangedValue(ByVal form_apparente As Control, ByRef valore_modificato As Double, ByVal Parametro_Aggiuntivo As String, _
-                                    ByVal nome As String, ByVal ode As OggettoDescrittoreClassFromDatabase, ByVal Valore_Originale As String, ByVal UnitaDiMisura As String, _
+                                    ByVal nome As String, ByVal ode As OggettoDescrittoreClass, ByVal Valore_Originale As String, ByVal UnitaDiMisura As String, _
                                     ByVal FormatoVisualizzazione As String, ByVal converter As ScaleConverter, ByVal minimo As Double, ByVal massimo As Double, _
                                     ByRef PressedCancel As Boolean, Optional ByVal EnableSimulationMode As Boolean = False, _
                                     Optional ByVal SimValue As String = "")

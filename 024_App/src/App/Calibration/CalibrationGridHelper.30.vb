@@ -1,6 +1,6 @@
 Imports DorroLio
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
 Imports AppState
 Imports CalibrationEditor
 Imports CalibrationEditor2
@@ -28,7 +28,7 @@ Partial Module CalibrationGridHelper
         CalibrationGlobals.CalibrationMenus(e).LayOutVettore.Refresh()
         LoadObjectDescriptor(e, m)
         ClearAnimationChannelTitles(e)
-        Dim objDesc As OggettoDescrittoreClassFromDatabase = CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m)
+        Dim objDesc As OggettoDescrittoreClass = CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m)
         SetBreakpointCount(e, objDesc.Bp2Count, objDesc.Bp1Count, CType(objDesc.riga(2), RigaClass).Format)
         PlaceholderHookB(e, True)
         ResetFilterHeaderHeight(e)
@@ -230,7 +230,7 @@ Partial Module CalibrationGridHelper
         ' TabelType is 0. CanaliAnimazioni(1) must therefore always exist. Animation is enabled
         ' for TabelType 0, or for TabelType 1 when both axis factory names are valid for channel 1
         ' and the object is not 3D.
-        If CalibrationGlobals.Calibrations(e).BasicCalibrationInfo.TabelType = 0 Or (CalibrationGlobals.Calibrations(e).BasicCalibrationInfo.TabelType = 1 And CalibrationGlobals.Calibrations(e).ECTCommObj.StoElfNameValidoRigido(CalibrationGlobals.Calibrations(e).CanaliAnimazioni(1).DbMisBasePuro_get(), testoFattoreOX) And CalibrationGlobals.Calibrations(e).ECTCommObj.StoElfNameValidoRigido(CalibrationGlobals.Calibrations(e).CanaliAnimazioni(1).DbMisBasePuro_get(), testoFattoreOY) And CType(CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), OggettoDescrittoreClassFromDatabase).ThreeD_type = False) Then
+        If CalibrationGlobals.Calibrations(e).BasicCalibrationInfo.TabelType = 0 Or (CalibrationGlobals.Calibrations(e).BasicCalibrationInfo.TabelType = 1 And CalibrationGlobals.Calibrations(e).ECTCommObj.StoElfNameValidoRigido(CalibrationGlobals.Calibrations(e).CanaliAnimazioni(1).DbMisBasePuro_get(), testoFattoreOX) And CalibrationGlobals.Calibrations(e).ECTCommObj.StoElfNameValidoRigido(CalibrationGlobals.Calibrations(e).CanaliAnimazioni(1).DbMisBasePuro_get(), testoFattoreOY) And CType(CalibrationGlobals.Calibrations(e).OGGETTI_ARRAY(m), OggettoDescrittoreClass).ThreeD_type = False) Then
             CalibrationGlobals.Calibrations(e).extern_animation_referenceOK = True
             SetAnimationActive(e, True)
             SetAnimationRequested(e, True)

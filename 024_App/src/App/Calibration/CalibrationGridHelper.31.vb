@@ -1,7 +1,7 @@
 Imports DevComponents.DotNetBar
 Imports TalvaLor
 Imports DorroLio
-Imports GallaNor
+Imports CalneZa
 Imports ECTSCLibrary2
 Imports ECTTabOrder
 Imports RemotableChartValueGetSetInterface
@@ -23,8 +23,8 @@ Partial Module CalibrationGridHelper
         Dim str As String
         Dim valore_riga_intervallo_2 As Double
         Dim valore_riga_intervallo1 As Double
-        Dim v_userCalClass2 As OggettoDescrittoreClassFromDatabase
-        Dim v_user_cal_class1 As OggettoDescrittoreClassFromDatabase
+        Dim v_userCalClass2 As OggettoDescrittoreClass
+        Dim v_user_cal_class1 As OggettoDescrittoreClass
         Dim ii As Integer
 
         AppState.CalibrationGlobals.CalibrationMenus(i_cal).Grid_Filter.ProtonicReversal = (AppState.CalibrationGlobals.RowCount = 1)

@@ -1,5 +1,5 @@
-Imports GallaNor
-Imports GallaNor.ECTConst
+Imports CalneZa
+Imports CalneZa.ECTConst
 Imports AppState
 Imports CalibrationEditor
 Imports CalibrationEditor2
@@ -58,10 +58,10 @@ Partial Module CalibrationGridHelper
 
         End If
 
-        Dim MyTab1asse As OggettoDescrittoreClassFromDatabase
-        Dim MyTab2asse As OggettoDescrittoreClassFromDatabase
+        Dim MyTab1asse As OggettoDescrittoreClass
+        Dim MyTab2asse As OggettoDescrittoreClass
 
-        Dim MyTab As OggettoDescrittoreClassFromDatabase
+        Dim MyTab As OggettoDescrittoreClass
 
         MyTab1asse = CalibrationGlobals.Calibrations(ArrayIndex).OGGETTI_ARRAY(CalibrationGlobals.Calibrations(ArrayIndex).OGGETTI_ARRAY(IndiceOggetto).Bp1SharedAxes_Index)
         MyTab2asse = CalibrationGlobals.Calibrations(ArrayIndex).OGGETTI_ARRAY(CalibrationGlobals.Calibrations(ArrayIndex).OGGETTI_ARRAY(IndiceOggetto).Bp2SharedAxes_Index)
@@ -271,7 +271,7 @@ Partial Module CalibrationGridHelper
 
 
         ' The corner cell takes the value colour, matching its grid back colour set earlier.
-        ApplicationModule.ContentArray.Vettore_colori(ArrayIndex, 0, 0) = GallaNor.ECTConst.COLORE_VALORI
+        ApplicationModule.ContentArray.Vettore_colori(ArrayIndex, 0, 0) = CalneZa.ECTConst.COLORE_VALORI
 
         If CANALI_ANIMAZIONE_CONFIGURATI = False Then
 

@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 Imports DorroLio
 
 Namespace App.Calibration
@@ -113,20 +113,20 @@ Partial Module CalibrationGridHelper
 
             ' The corner cell takes the value colour rather than the header colour. Vettore_colori
             ' is given the same colour at the end.
-            Call AppState.CalibrationGlobals.CalibrationMenus(VettoreFinestraIndex).Grid_Filter.SetFilteredCellBackColor(0, 0, GallaNor.ECTConst.COLORE_VALORI)
+            Call AppState.CalibrationGlobals.CalibrationMenus(VettoreFinestraIndex).Grid_Filter.SetFilteredCellBackColor(0, 0, CalneZa.ECTConst.COLORE_VALORI)
             locString = " #\# "
             Call AppState.CalibrationGlobals.CalibrationMenus(VettoreFinestraIndex).Grid_Filter.SetCelltext(0, 0, locString, "")
 
 
             For locIndexBp1 = 1 To .OGGETTI_ARRAY(IndexArray).Bp1Count
-                Call AppState.CalibrationGlobals.CalibrationMenus(VettoreFinestraIndex).Grid_Filter.SetFilteredCellBackColor(0, locIndexBp1, GallaNor.ECTConst.COLORE_INTESTAZIONI)
+                Call AppState.CalibrationGlobals.CalibrationMenus(VettoreFinestraIndex).Grid_Filter.SetFilteredCellBackColor(0, locIndexBp1, CalneZa.ECTConst.COLORE_INTESTAZIONI)
             Next
             For locIndexBp2 = 1 To .OGGETTI_ARRAY(IndexArray).Bp2Count
-                Call AppState.CalibrationGlobals.CalibrationMenus(VettoreFinestraIndex).Grid_Filter.SetFilteredCellBackColor(locIndexBp2, 0, GallaNor.ECTConst.COLORE_INTESTAZIONI)
+                Call AppState.CalibrationGlobals.CalibrationMenus(VettoreFinestraIndex).Grid_Filter.SetFilteredCellBackColor(locIndexBp2, 0, CalneZa.ECTConst.COLORE_INTESTAZIONI)
             Next
             For locIndexBp2 = 1 To AppState.CalibrationGlobals.Calibrations(VettoreFinestraIndex).OGGETTI_ARRAY(IndexArray).Bp2Count
                 For locIndexBp1 = 1 To AppState.CalibrationGlobals.Calibrations(VettoreFinestraIndex).OGGETTI_ARRAY(IndexArray).Bp1Count
-                    Call AppState.CalibrationGlobals.CalibrationMenus(VettoreFinestraIndex).Grid_Filter.SetFilteredCellBackColor(locIndexBp2, locIndexBp1, GallaNor.ECTConst.COLORE_VALORI)
+                    Call AppState.CalibrationGlobals.CalibrationMenus(VettoreFinestraIndex).Grid_Filter.SetFilteredCellBackColor(locIndexBp2, locIndexBp1, CalneZa.ECTConst.COLORE_VALORI)
                 Next
             Next
 

@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 Imports AppState
 
 
@@ -11,7 +11,7 @@ Partial Module CalibrationGridHelper
     ''' state.
     ''' </summary>
     Public Sub LoadObjectTable2(ByVal deviceId As Integer, ByVal mdi_id As Integer, Optional ByVal programmaticamente_flag As Boolean = False)
-        Dim riga As OggettoDescrittoreClassFromDatabase
+        Dim riga As OggettoDescrittoreClass
         Dim buffer_to_read As UInt64
         Dim valore As Double
         Dim i, j, offset, offset_assoluto As Int32

@@ -3,13 +3,13 @@ Imports DevComponents.DotNetBar
 Imports RemoteDeviceManagementStartStop.RemoteDeviceManagementStartStop
 Imports DevComponents.Editors
 Imports RemoteDeviceManagementInterface.IRDMProvider
-Imports GallaNor.BRISATIXConst
+Imports CalneZa.BRISATIXConst
 Imports RemotableChartValueGetSetInterface.IChartRemotableClientInterface
 Imports RemotableChartValueGetSetStartStop.RemotableChartValueGetSetStartStop
 Imports System.Reflection.Emit
 Imports DorroLio
 Imports System.Runtime.InteropServices
-Imports GallaNor
+Imports CalneZa
 Imports TalvaLor.TalvaLorModule
 Imports CalibrationEditor
 Imports Calibration.Comparison
@@ -58,13 +58,13 @@ Partial Friend Module CalibrationGridHelper
                 ' other mode treats them as compatible.
                 Select Case AppState.CalibrationGlobals.Calibrations(ind_calibr).CompareMode_Class
                     Case 2
-                        If CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg), GallaNor.OggettoDescrittoreClass).FactoryName <> CType(AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero), GallaNor.OggettoDescrittoreClass).FactoryName Then
+                        If CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg), CalneZa.OggettoDescrittoreClass).FactoryName <> CType(AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero), CalneZa.OggettoDescrittoreClass).FactoryName Then
                             bOggettiCompatibili = False
                         End If
 
 
                     Case 1
-                        If (CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg), GallaNor.OggettoDescrittoreClass).byte_inizio.QByte <> CType(AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero), GallaNor.OggettoDescrittoreClass).byte_inizio.QByte) Then
+                        If (CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg), CalneZa.OggettoDescrittoreClass).byte_inizio.QByte <> CType(AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero), CalneZa.OggettoDescrittoreClass).byte_inizio.QByte) Then
                             bOggettiCompatibili = False
                         End If
                 End Select
@@ -88,8 +88,8 @@ Partial Friend Module CalibrationGridHelper
                 ' Dimensions come from the comparison window's object: kk rows (Bp2Count) and k
                 ' columns (Bp1Count). Bounds are inclusive, so row 0 and column 0 hold the
                 ' breakpoints; e.g. 16 by 8 gives a 17 by 9 array.
-                kk = CType(AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero), GallaNor.OggettoDescrittoreClass).Bp2Count
-                k = CType(AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero), GallaNor.OggettoDescrittoreClass).Bp1Count
+                kk = CType(AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero), CalneZa.OggettoDescrittoreClass).Bp2Count
+                k = CType(AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero), CalneZa.OggettoDescrittoreClass).Bp1Count
 
                 ReDim tmp_bool_vettore(kk, k)
                 For j As Integer = 0 To kk
@@ -158,8 +158,8 @@ Partial Friend Module CalibrationGridHelper
 
             ' Here k is the row count (Bp2Count) and kk the column count (Bp1Count), the reverse
             ' of the pass above.
-            k = CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg), GallaNor.OggettoDescrittoreClass).Bp2Count
-            kk = CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg), GallaNor.OggettoDescrittoreClass).Bp1Count
+            k = CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg), CalneZa.OggettoDescrittoreClass).Bp2Count
+            kk = CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg), CalneZa.OggettoDescrittoreClass).Bp1Count
 
             ReDim tmp_bool_vettore(k, kk)
             For i As Integer = 0 To k
@@ -319,8 +319,8 @@ Partial Friend Module CalibrationGridHelper
             ' Valid positions run from 1 to Count. Row and column 0 hold breakpoints, so they are
             ' never highlighted. The row index is LastBp2_trovato and the column index is
             ' LastBp1_trovato.
-            bBp2_ok = AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp2_trovato > 0 And AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp2_trovato <= CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg), GallaNor.OggettoDescrittoreClass).Bp2Count
-            bBp1_ok = AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp1_trovato > 0 And AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp1_trovato <= CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg), GallaNor.OggettoDescrittoreClass).Bp1Count
+            bBp2_ok = AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp2_trovato > 0 And AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp2_trovato <= CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg), CalneZa.OggettoDescrittoreClass).Bp2Count
+            bBp1_ok = AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp1_trovato > 0 And AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp1_trovato <= CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg), CalneZa.OggettoDescrittoreClass).Bp1Count
             If bBp2_ok And bBp1_ok Then
                 AppState.CalibrationGlobals.CalibrationMenus(ind_calibr).Grid_Filter.SetFilteredCellForeColor(AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp2_trovato, AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp1_trovato, Color.Black)
                 AppState.CalibrationGlobals.CalibrationMenus(ind_calibr).Grid_Filter.SetFilteredCellBackColor(AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp2_trovato, AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp1_trovato, ApplicationModule.ContentArray.Vettore_colori(ind_calibr, AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp2_trovato, AppState.CalibrationGlobals.Calibrations(ind_calibr).LastBp1_trovato))
@@ -336,7 +336,7 @@ Partial Friend Module CalibrationGridHelper
     ''' </summary>
     Function GetDataTypeCode(ByVal ind_calibr As Integer, ByVal indice_ogg As Integer, ByVal nj As Integer, ByVal ni As Integer) As Integer
         Dim il_NJ As Integer = 2
-        Dim tipondim As Byte = CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg), GallaNor.OggettoDescrittoreClass).tipondim
+        Dim tipondim As Byte = CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg), CalneZa.OggettoDescrittoreClass).tipondim
         If tipondim = 2 Then
 
             If ni = 0 And nj <> 0 Then
@@ -349,7 +349,7 @@ Partial Friend Module CalibrationGridHelper
                 End If
             End If
         Else
-            Select Case CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg), GallaNor.OggettoDescrittoreClass).tipo
+            Select Case CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(indice_ogg), CalneZa.OggettoDescrittoreClass).tipo
                 'Il volume e le var temperatura vanno messe a posto
                 Case 60, 61
                     il_NJ = 3
@@ -373,7 +373,7 @@ Partial Friend Module CalibrationGridHelper
         ' was thrown.
         Try
             Dim valore_ulong, valore_letto As ULong
-            Dim tmp_DescrOggetto As OggettoDescrittoreClassFromDatabase
+            Dim tmp_DescrOggetto As OggettoDescrittoreClass
             tmp_DescrOggetto = AppState.CalibrationGlobals.Calibrations(Gu).OGGETTI_ARRAY(indice_ogg)
 
             If CType(tmp_DescrOggetto, OggettoDescrittoreClass).BpVirtuali Then
@@ -417,7 +417,7 @@ Partial Friend Module CalibrationGridHelper
         Dim tmp_val_ulong As ULong
         Dim tmp_val_double As Double
         Dim il_NJ As Integer
-        Dim tmp_DescrOggetto As OggettoDescrittoreClassFromDatabase
+        Dim tmp_DescrOggetto As OggettoDescrittoreClass
 
         ' Here nt is the object index, passed to GetDataTypeCode as indice_ogg, whereas in
         ' ComputeScaledValues nt is already the riga index used for scaling.
@@ -454,7 +454,7 @@ Partial Friend Module CalibrationGridHelper
         Dim tmp_val_char As Byte
         Dim tmp_val_ulong As ULong
         Dim il_NJ As Integer
-        Dim tmp_DescrOggetto As OggettoDescrittoreClassFromDatabase
+        Dim tmp_DescrOggetto As OggettoDescrittoreClass
 
         GetScaledValue = 0
         il_NJ = GetDataTypeCode(Gu, nt, nj, ni)
@@ -482,7 +482,7 @@ Partial Friend Module CalibrationGridHelper
                 If IsVectorFlagSet(ind_calibr) Then
                     Dim indice_ultimo_ogg As Integer = AppState.CalibrationGlobals.Calibrations(ind_calibr).indice_ultimo_oggetto_selezionato
                     If indice_ultimo_ogg > 0 Then
-                        Select Case CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(ind_calibr).indice_ultimo_oggetto_selezionato), GallaNor.OggettoDescrittoreClass).tipondim
+                        Select Case CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(ind_calibr).indice_ultimo_oggetto_selezionato), CalneZa.OggettoDescrittoreClass).tipondim
                             Case 1, 2
                                 AppState.CalibrationGlobals.CalibrationMenus(ind_calibr).SetToolbarItemVisibility(AppState.CalibrationGlobals.CalibrationMenus(ind_calibr).ToolStripVettore.Items("BUTTON21"), True)
                                 ' The button stays visible with TargetForExport -1 when there is
@@ -493,7 +493,7 @@ Partial Friend Module CalibrationGridHelper
                                 If soft_version_calibr_comb > -1 Then
                                     Dim indice_ultimo_ogg_comb As Integer = AppState.CalibrationGlobals.Calibrations(soft_version_calibr_comb).indice_ultimo_oggetto_selezionato
                                     If indice_ultimo_ogg_comb > 0 Then
-                                        If CType(AppState.CalibrationGlobals.Calibrations(soft_version_calibr_comb).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(soft_version_calibr_comb).indice_ultimo_oggetto_selezionato), GallaNor.OggettoDescrittoreClass).tipondim = CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(ind_calibr).indice_ultimo_oggetto_selezionato), GallaNor.OggettoDescrittoreClass).tipondim Then
+                                        If CType(AppState.CalibrationGlobals.Calibrations(soft_version_calibr_comb).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(soft_version_calibr_comb).indice_ultimo_oggetto_selezionato), CalneZa.OggettoDescrittoreClass).tipondim = CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(ind_calibr).indice_ultimo_oggetto_selezionato), CalneZa.OggettoDescrittoreClass).tipondim Then
                                             AppState.CalibrationGlobals.Calibrations(ind_calibr).TargetForExport = soft_version_calibr_comb
                                         End If
                                     End If

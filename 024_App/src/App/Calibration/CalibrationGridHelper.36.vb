@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 Imports AppState.CalibrationGlobals
 
 Namespace App.Calibration
@@ -9,8 +9,8 @@ Partial Module CalibrationGridHelper
 	'############################################################################################################
 
 	Public Sub ExportTable(ByVal calibIndex As Integer)
-		Dim OGG As GallaNor.OggettoDescrittoreClassFromDatabase = Nothing
-		Dim OGG2 As GallaNor.OggettoDescrittoreClassFromDatabase = Nothing
+		Dim OGG As CalneZa.OggettoDescrittoreClass = Nothing
+		Dim OGG2 As CalneZa.OggettoDescrittoreClass = Nothing
 		Dim m As Integer, n As Integer, indice_oggetto As Integer
 		Dim num_col As Integer, num_Righe As Integer
 		Dim num_col2 As Integer = Nothing
@@ -245,15 +245,15 @@ Partial Module CalibrationGridHelper
 		' Valid dimensions give cell (0,0) the values colour and disable BUTTON08 and BUTTON09.
 		' Otherwise it gets the changes colour and the buttons follow the table type.
 		If AreVectorDimensionsValid(calibIndex, objectIndex) Then
-			If CalibrationEditor.ApplicationModule.VectorView.Vettore_colori(calibIndex, 0, 0) <> GallaNor.ECTConst.COLORE_VALORI Then
-				CalibrationEditor.ApplicationModule.VectorView.Vettore_colori(calibIndex, 0, 0) = GallaNor.ECTConst.COLORE_VALORI
+			If CalibrationEditor.ApplicationModule.VectorView.Vettore_colori(calibIndex, 0, 0) <> CalneZa.ECTConst.COLORE_VALORI Then
+				CalibrationEditor.ApplicationModule.VectorView.Vettore_colori(calibIndex, 0, 0) = CalneZa.ECTConst.COLORE_VALORI
 				Valori_Assegnati = True
 			End If
 			CalibrationMenus(calibIndex).SetToolbarItemEnable(CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON08"), False)
 			CalibrationMenus(calibIndex).SetToolbarItemEnable(CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON09"), False)
 		Else
-			If CalibrationEditor.ApplicationModule.VectorView.Vettore_colori(calibIndex, 0, 0) <> GallaNor.ECTConst.COLORE_MODIFICHE_G Then
-				CalibrationEditor.ApplicationModule.VectorView.Vettore_colori(calibIndex, 0, 0) = GallaNor.ECTConst.COLORE_MODIFICHE_G
+			If CalibrationEditor.ApplicationModule.VectorView.Vettore_colori(calibIndex, 0, 0) <> CalneZa.ECTConst.COLORE_MODIFICHE_G Then
+				CalibrationEditor.ApplicationModule.VectorView.Vettore_colori(calibIndex, 0, 0) = CalneZa.ECTConst.COLORE_MODIFICHE_G
 				Valori_Assegnati = True
 			End If
 			CalibrationMenus(calibIndex).SetToolbarItemEnable(CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON08"), ColumnEnabledFlags(Calibrations(calibIndex).BasicCalibrationInfo.TabelType))
@@ -276,7 +276,7 @@ Partial Module CalibrationGridHelper
 		num_oggetti = Calibrations(calibIndex).num_oggetti
 		' Objects are stored from index 1. Entry 0 is never touched.
 		For i = 1 To num_oggetti
-			CType(Calibrations(calibIndex).OGGETTI_ARRAY(i), GallaNor.OggettoDescrittoreClass).GiaLetto = True
+			CType(Calibrations(calibIndex).OGGETTI_ARRAY(i), CalneZa.OggettoDescrittoreClass).GiaLetto = True
 		Next
 	End Sub
 	'############################################################################################################
@@ -285,7 +285,7 @@ Partial Module CalibrationGridHelper
 		Dim num_oggetti As Integer
 		num_oggetti = Calibrations(calibIndex).num_oggetti
 		For i = 1 To num_oggetti
-			CType(Calibrations(calibIndex).OGGETTI_ARRAY(i), GallaNor.OggettoDescrittoreClass).GiaLetto = False
+			CType(Calibrations(calibIndex).OGGETTI_ARRAY(i), CalneZa.OggettoDescrittoreClass).GiaLetto = False
 		Next
 	End Sub
 	'############################################################################################################
@@ -298,7 +298,7 @@ Partial Module CalibrationGridHelper
 		Dim rawMin As ULong, rawMax As ULong
 		Dim z As Double
 		Dim testoMin As String, testoValore As String, parentesi As String
-		Dim OGG As GallaNor.OggettoDescrittoreClassFromDatabase
+		Dim OGG As CalneZa.OggettoDescrittoreClass
 		OGG = Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex)
 		Select Case OGG.tipoBP
 			Case 2
@@ -308,13 +308,13 @@ Partial Module CalibrationGridHelper
 						' bound is the minimum engineering value the variable's scaling and size
 						' allow.
 						Dim Scmm = OGG.riga(rigaIndex).Scaling
-						Dim f1 = CType(OGG, GallaNor.OggettoDescrittoreClass).BytesSingolaVar
-						Dim fBitLenght = CType(OGG, GallaNor.OggettoDescrittoreClass).lunghezza_in_bytes.QBit
-						Dim Sign = CType(OGG, GallaNor.OggettoDescrittoreClass).Signed
-						Dim Float = CType(OGG, GallaNor.OggettoDescrittoreClass).FloatValue
+						Dim f1 = CType(OGG, CalneZa.OggettoDescrittoreClass).BytesSingolaVar
+						Dim fBitLenght = CType(OGG, CalneZa.OggettoDescrittoreClass).lunghezza_in_bytes.QBit
+						Dim Sign = CType(OGG, CalneZa.OggettoDescrittoreClass).Signed
+						Dim Float = CType(OGG, CalneZa.OggettoDescrittoreClass).FloatValue
 						Dim num_elementi2 As ULong = 0
 						Dim num_elementi3 As ULong = 0
-						GallaNor.EvneZa.MinMaxIngCalcolato(Scmm, f1, fBitLenght, Sign, Float, j, iii, num_elementi2, num_elementi3)
+						CalneZa.EvneZa.MinMaxIngCalcolato(Scmm, f1, fBitLenght, Sign, Float, j, iii, num_elementi2, num_elementi3)
 						z = j
 					Else
 						ComputeScaledValues(calibIndex, objectIndex, row, col - 1, rigaIndex, valMin, valMax, rawMin, rawMax)
@@ -336,13 +336,13 @@ Partial Module CalibrationGridHelper
 				ElseIf col = 0 Then
 					If row = GetFirstBp2Visible(calibIndex, objectIndex) Then
 						Dim Scmm = OGG.riga(rigaIndex).Scaling
-						Dim f1 = CType(OGG, GallaNor.OggettoDescrittoreClass).BytesSingolaVar
-						Dim fBitLenght = CType(OGG, GallaNor.OggettoDescrittoreClass).lunghezza_in_bytes.QBit
-						Dim Sign = CType(OGG, GallaNor.OggettoDescrittoreClass).Signed
-						Dim Float = CType(OGG, GallaNor.OggettoDescrittoreClass).FloatValue
+						Dim f1 = CType(OGG, CalneZa.OggettoDescrittoreClass).BytesSingolaVar
+						Dim fBitLenght = CType(OGG, CalneZa.OggettoDescrittoreClass).lunghezza_in_bytes.QBit
+						Dim Sign = CType(OGG, CalneZa.OggettoDescrittoreClass).Signed
+						Dim Float = CType(OGG, CalneZa.OggettoDescrittoreClass).FloatValue
 						Dim num_elementi2 As ULong = 0
 						Dim num_elementi3 As ULong = 0
-						GallaNor.EvneZa.MinMaxIngCalcolato(Scmm, f1, fBitLenght, Sign, Float, j, iii, num_elementi2, num_elementi3)
+						CalneZa.EvneZa.MinMaxIngCalcolato(Scmm, f1, fBitLenght, Sign, Float, j, iii, num_elementi2, num_elementi3)
 						z = j
 					Else
 						ComputeScaledValues(calibIndex, objectIndex, row - 1, col, rigaIndex, valMin, valMax, rawMin, rawMax)
@@ -363,7 +363,7 @@ Partial Module CalibrationGridHelper
 			Case Else
 				Dim formato As String = CType(OGG.riga(rigaIndex), RigaClass).Format
 				' With virtual breakpoints, every row except 2 is shown as a whole number.
-				If CType(OGG, GallaNor.OggettoDescrittoreClass).BpVirtuali And Not (rigaIndex = 2) Then formato = "0"
+				If CType(OGG, CalneZa.OggettoDescrittoreClass).BpVirtuali And Not (rigaIndex = 2) Then formato = "0"
 				CalibrationMenus(calibIndex).Grid_Filter.SetCelltext(row, col, FORMATTA_VALORE(value, formato), "")
 		End Select
 		OGG = Nothing
@@ -385,26 +385,26 @@ Partial Module CalibrationGridHelper
 		End If
 	End Function
 	'############################################################################################################
-	Public Function ReadObjectBytes(ByVal calibIndex As Integer, ByRef oggetto As OggettoDescrittoreClassFromDatabase, ByRef buffer As Byte(), ByVal address As Long) As Boolean
+	Public Function ReadObjectBytes(ByVal calibIndex As Integer, ByRef oggetto As OggettoDescrittoreClass, ByRef buffer As Byte(), ByVal address As Long) As Boolean
 		Dim b1 As Byte, b0 As Byte
 		ReadObjectBytes = False
 		Dim i As Integer, j As Integer, start As Integer, finish As Integer, inc As Integer
-		If (CType(oggetto, GallaNor.OggettoDescrittoreClass).tipo = 9) Then
+		If (CType(oggetto, CalneZa.OggettoDescrittoreClass).tipo = 9) Then
 			If Not ReadValueFromBytes(calibIndex, address, b0) Then Exit Function
 			' A bit field that runs past bit 7 spans two bytes. For example, start bit 6 with
 			' length 4 reaches bit 9, so the next address is read as well.
-			If (CType(oggetto, GallaNor.OggettoDescrittoreClass).byte_inizio.QBit + CType(oggetto, GallaNor.OggettoDescrittoreClass).lunghezza_in_bytes.QBit) > 8 Then
+			If (CType(oggetto, CalneZa.OggettoDescrittoreClass).byte_inizio.QBit + CType(oggetto, CalneZa.OggettoDescrittoreClass).lunghezza_in_bytes.QBit) > 8 Then
 				If Not ReadValueFromBytes(calibIndex, address + 1, b1) Then Exit Function
 			Else
 				b1 = 0
 			End If
 			' Only buffer(0) is written for a bit field. The rest of the buffer is left as it was.
-			buffer(0) = valore_dei_bit_integer(b0, b1, CType(oggetto, GallaNor.OggettoDescrittoreClass).byte_inizio.QBit, CType(oggetto, GallaNor.OggettoDescrittoreClass).byte_inizio.QBit + CType(oggetto, GallaNor.OggettoDescrittoreClass).lunghezza_in_bytes.QBit - 1, Calibrations(calibIndex).ECTCommObj.DevIDVAR(Calibrations(calibIndex).BasicCalibrationInfo.Devicename).LSBMSB)
+			buffer(0) = valore_dei_bit_integer(b0, b1, CType(oggetto, CalneZa.OggettoDescrittoreClass).byte_inizio.QBit, CType(oggetto, CalneZa.OggettoDescrittoreClass).byte_inizio.QBit + CType(oggetto, CalneZa.OggettoDescrittoreClass).lunghezza_in_bytes.QBit - 1, Calibrations(calibIndex).ECTCommObj.DevIDVAR(Calibrations(calibIndex).BasicCalibrationInfo.Devicename).LSBMSB)
 		Else
 
 			' Single-byte values need no byte order. Wider values are placed by the device's
 			' LSBMSB setting.
-			Select Case GallaNor.MathModule.LimitaIntegerA(4, CType(oggetto, GallaNor.OggettoDescrittoreClass).BytesSingolaVar)
+			Select Case CalneZa.MathModule.LimitaIntegerA(4, CType(oggetto, CalneZa.OggettoDescrittoreClass).BytesSingolaVar)
 				Case 1
 					start = 0
 					finish = 0
@@ -412,10 +412,10 @@ Partial Module CalibrationGridHelper
 				Case Else
 					If Calibrations(calibIndex).ECTCommObj.DevIDVAR(Calibrations(calibIndex).BasicCalibrationInfo.Devicename).LSBMSB Then
 						start = 0
-						finish = CType(oggetto, GallaNor.OggettoDescrittoreClass).BytesSingolaVar - 1
+						finish = CType(oggetto, CalneZa.OggettoDescrittoreClass).BytesSingolaVar - 1
 						inc = 1
 					Else
-						start = CType(oggetto, GallaNor.OggettoDescrittoreClass).BytesSingolaVar - 1
+						start = CType(oggetto, CalneZa.OggettoDescrittoreClass).BytesSingolaVar - 1
 						finish = 0
 						inc = -1
 					End If

@@ -1,5 +1,5 @@
 Imports System.Data.OleDb
-Imports GallaNor
+Imports CalneZa
 Imports GallaNor.GridFilter
 Imports DevComponents.DotNetBar
 Imports DevSkin
@@ -69,7 +69,7 @@ Partial Module CalibrationGridHelper
     End Function
 
 
-    Public Function ConvertRawValue(ByVal Valore As UInt64, ByVal RigaClass As RigaClassFromDatabase, ByVal BytesSingolaVar As Integer, ByVal Signed As Boolean) As Double
+    Public Function ConvertRawValue(ByVal Valore As UInt64, ByVal RigaClass As RigaClass, ByVal BytesSingolaVar As Integer, ByVal Signed As Boolean) As Double
         Return (RigaClass.Scaling.Bintoing_X(Valore, BytesSingolaVar, Signed))
     End Function
 

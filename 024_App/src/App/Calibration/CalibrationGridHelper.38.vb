@@ -1,5 +1,5 @@
 Imports TplCalibrationClass
-Imports GallaNor
+Imports CalneZa
 Imports AppState.CalibrationGlobals
 Imports ChartLayoutHelpers
 Imports ChartVisibilityHelpers
@@ -302,7 +302,7 @@ Partial Module CalibrationGridHelper
 
         Dim outerflag As Boolean
 
-        Dim MYOGG As OggettoDescrittoreClassFromDatabase = Calibrations(Me_index).OGGETTI_ARRAY(item)
+        Dim MYOGG As OggettoDescrittoreClass = Calibrations(Me_index).OGGETTI_ARRAY(item)
 
         If Calibrations(Me_index).BasicCalibrationInfo.TabelType = 1 And Not MYOGG.GiaLetto Then
             ' The end address is inclusive. For example, a start of 256 and a length of 16 read

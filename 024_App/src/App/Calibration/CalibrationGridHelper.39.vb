@@ -8,7 +8,7 @@ Imports DevComponents.AdvTree
 Imports DevComponents.DotNetBar
 Imports DorroLio
 Imports DorroLio.ECTDevXMLClass
-Imports GallaNor
+Imports CalneZa
 Imports GallaNor.AppFlags
 Imports Nevron.Chart
 
@@ -234,7 +234,7 @@ Namespace App.Calibration
 
         End Sub
 
-        Public Function FormatUnitSuffix(ByVal AppoggioEdt As OggettoDescrittoreClassFromDatabase) As String
+        Public Function FormatUnitSuffix(ByVal AppoggioEdt As OggettoDescrittoreClass) As String
 
             If CType(AppoggioEdt, OggettoDescrittoreClass).Unita = "" Then
 
@@ -445,7 +445,7 @@ Namespace App.Calibration
         End Sub
 
         Public Function VerificaVisibilitaStream(ByVal IdTabMdi As Integer,
-                                                 ByVal oggetto_descrittore As OggettoDescrittoreClassFromDatabase) As Boolean
+                                                 ByVal oggetto_descrittore As OggettoDescrittoreClass) As Boolean
 
             ' For an empty groupList UBound is -1, so the loop does not run and the result is
             ' False.

@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports TalvaLor
 Imports ECTCheckSumProvider
-Imports GallaNor
+Imports CalneZa
 Imports AppState
 Imports AppState2
 Imports App.Calibration2

@@ -9,8 +9,9 @@ Imports GallaNor.PlotLibModule
 Imports RemotableChartValueGetSetInterface.ECTChartCommandsCharts
 Imports DevComponents.DotNetBar.Controls
 Imports GallaNor
+Imports CalneZa
 Imports GallaNor.TransProtocolModule
-Imports GallaNor.EvneZa
+Imports CalneZa.EvneZa
 Imports ECTReportSupport
 Imports RemoteDeviceManagementInterface
 Imports DorroLio.FileTypesModule
@@ -42,7 +43,7 @@ Partial Module CalibrationGridHelper
         'GESTIONE EVENTO MODIFICA CELLA IN REAL
 
 
-        Dim descriptor As OggettoDescrittoreClassFromDatabase = Nothing
+        Dim descriptor As OggettoDescrittoreClass = Nothing
         Dim retIndexA, retIndexB As Integer
         Dim aRetScaleConverter As New ScaleConverter
         Dim retValueA, retValueB As Double
@@ -143,7 +144,7 @@ Partial Module CalibrationGridHelper
 
         'gestione evento modifica stato in real se nro Byte associati = nro oggetto.
         'in tal caso il valore + grande o + piccolo che posso modificare è dovuto ad altri oggetti. 
-        Dim descriptor As OggettoDescrittoreClassFromDatabase
+        Dim descriptor As OggettoDescrittoreClass
         Dim retIndexA As Integer
         Dim retIndexB As Integer
         Dim aRetScaleConverter As New ScaleConverter
@@ -251,7 +252,7 @@ Partial Module CalibrationGridHelper
     Public Sub SelectPlacedNodes(ByVal calibIndex As Integer, ByVal objIndex As Integer, ByVal showNodes As Boolean)
         'cerco tutti i places relativi ad 1 oggetto e li mostro
         'evidentemente in questo caso dovrò avere caso mai + di un  device principale
-        For Each place As String In DirectCast(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex), GallaNor.OggettoDescrittoreClass).Places
+        For Each place As String In DirectCast(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex), CalneZa.OggettoDescrittoreClass).Places
             Dim node As DevComponents.AdvTree.Node = FindDeviceNode(calibIndex, place)
             ' Places with no matching node are skipped; for a match, the parent node's comparison
             ' columns are updated.
@@ -303,7 +304,7 @@ Partial Module CalibrationGridHelper
     Public Function IsEditableObjectType(ByVal calibIndex As Integer, ByVal objIndex As Integer) As Boolean
         ' The listed tipo codes cannot be edited; any other code, including one not listed here,
         ' counts as editable.
-        Select Case DirectCast(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex), GallaNor.OggettoDescrittoreClass).tipo
+        Select Case DirectCast(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objIndex), CalneZa.OggettoDescrittoreClass).tipo
             Case 1, 6, 9, 12, 13, 14, 15, 16, 17, 18, 19, 20, _
             22, 23, 24, 25, 26, 27, 28, 29, 30
                 Return False

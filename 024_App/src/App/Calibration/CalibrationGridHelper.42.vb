@@ -1,5 +1,5 @@
 Imports TalvaLor.Calibration
-Imports GallaNor.StringModule
+Imports CalneZa.StringModule
 
 Namespace App.Calibration
 Partial Module CalibrationGridHelper
@@ -90,11 +90,11 @@ Partial Module CalibrationGridHelper
                     ' Index 0 of OGGETTI_ARRAY is never examined, here or in the later scans;
                     ' descriptors are read from index 1.
                     For Kq = 1 To UBound(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY)
-                        If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(Kq), GallaNor.OggettoDescrittoreClass).tipo = 50 Then
+                        If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(Kq), CalneZa.OggettoDescrittoreClass).tipo = 50 Then
 
-                            Dim nome_file_factory As String = CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(Kq), GallaNor.OggettoDescrittoreClass).FactoryName
-                            Dim nome_file_var As String = CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(Kq), GallaNor.OggettoDescrittoreClass).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1).Trim
-                            Dim nome_file_ASAP As String = CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(Kq), GallaNor.OggettoDescrittoreClass).ASAPName.Trim
+                            Dim nome_file_factory As String = CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(Kq), CalneZa.OggettoDescrittoreClass).FactoryName
+                            Dim nome_file_var As String = CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(Kq), CalneZa.OggettoDescrittoreClass).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1).Trim
+                            Dim nome_file_ASAP As String = CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(Kq), CalneZa.OggettoDescrittoreClass).ASAPName.Trim
 
                             Dim nome_usato As String = ""
                             ' There is no Case Else, here or in the blocks below. A
@@ -131,15 +131,15 @@ Partial Module CalibrationGridHelper
                             ' The type-50 block is always ASCII with an empty unit, and its value
                             ' comes from Name, not from the dataset.
                             Strings_sb.Append(Environment.NewLine)
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE>" & Environment.NewLine)
                             LIVELLO_INDENTATURA += 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & nome_usato & "</SHORT-NAME>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & nome_usato & "</SHORT-NAME>" & Environment.NewLine)
 
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>ASCII</CATEGORY>" & Environment.NewLine)
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUE-CONT>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>ASCII</CATEGORY>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUE-CONT>" & Environment.NewLine)
                             LIVELLO_INDENTATURA += 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve""></UNIT-DISPLAY-NAME>" & Environment.NewLine)
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUES-PHYS>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve""></UNIT-DISPLAY-NAME>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUES-PHYS>" & Environment.NewLine)
                             Dim stringa_finale As String = ""
                             ' Every character, padding spaces included, is written as a numeric
                             ' character reference, so nothing in Name needs escaping. For example,
@@ -150,11 +150,11 @@ Partial Module CalibrationGridHelper
                                 stringa_finale += "&#" & Asc(Name_registro.Substring(i, 1)).ToString.Trim & ";"
                             Next
                             LIVELLO_INDENTATURA += 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<VT xml:space="" preserve"">" & stringa_finale & "</VT>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<VT xml:space="" preserve"">" & stringa_finale & "</VT>" & Environment.NewLine)
                             LIVELLO_INDENTATURA -= 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUES-PHYS>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUES-PHYS>" & Environment.NewLine)
                             LIVELLO_INDENTATURA -= 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUE-CONT>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUE-CONT>" & Environment.NewLine)
 
                             ' History is looked up with the descriptor's own index. The length
                             ' check skips it when historys has no entry at that index.
@@ -163,7 +163,7 @@ Partial Module CalibrationGridHelper
                             End If
 
                             LIVELLO_INDENTATURA -= 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-INSTANCE>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-INSTANCE>" & Environment.NewLine)
 
                             ' Only the first type-50 descriptor is exported.
                             Exit For
@@ -199,10 +199,10 @@ Partial Module CalibrationGridHelper
                         ' The factory name is compared untrimmed and exactly, and the first
                         ' descriptor from index 1 on wins. With no match, tipo_variabile stays 0
                         ' and is written as VALUE, and no history is added.
-                        If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq), GallaNor.OggettoDescrittoreClass).FactoryName = nome_file_factory Then
+                        If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq), CalneZa.OggettoDescrittoreClass).FactoryName = nome_file_factory Then
 
 
-                            tipo_variabile = CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq), GallaNor.OggettoDescrittoreClass).tipo
+                            tipo_variabile = CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq), CalneZa.OggettoDescrittoreClass).tipo
                             indice_all_interno_matrice_generale = kq
 
                             Exit For
@@ -211,34 +211,34 @@ Partial Module CalibrationGridHelper
 
 
                     Strings_sb.Append(Environment.NewLine)
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE>" & Environment.NewLine)
                     LIVELLO_INDENTATURA += 1
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & nome_usato & "</SHORT-NAME>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & nome_usato & "</SHORT-NAME>" & Environment.NewLine)
                     ' Type 6 is written as escaped text; any other type, including an unmatched
                     ' entry, is written as a number.
                     If tipo_variabile = 6 Then
-                        Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>ASCII</CATEGORY>" & Environment.NewLine)
+                        Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>ASCII</CATEGORY>" & Environment.NewLine)
                     Else
-                        Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>VALUE</CATEGORY>" & Environment.NewLine)
+                        Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>VALUE</CATEGORY>" & Environment.NewLine)
                     End If
 
 
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUE-CONT>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUE-CONT>" & Environment.NewLine)
                     LIVELLO_INDENTATURA += 1
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve"">" & PULISCI_STRINGA_PER_XML(Convert.ToString(dr("Var_Unit"))) & "</UNIT-DISPLAY-NAME>" & Environment.NewLine)
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUES-PHYS>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve"">" & PULISCI_STRINGA_PER_XML(Convert.ToString(dr("Var_Unit"))) & "</UNIT-DISPLAY-NAME>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUES-PHYS>" & Environment.NewLine)
                     LIVELLO_INDENTATURA += 1
                     If tipo_variabile = 6 Then
-                        Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<VT xml:space="" preserve"">" & PULISCI_STRINGA_PER_XML(Convert.ToString(dr("Var_Value"))) & "</VT>" & Environment.NewLine)
+                        Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<VT xml:space="" preserve"">" & PULISCI_STRINGA_PER_XML(Convert.ToString(dr("Var_Value"))) & "</VT>" & Environment.NewLine)
                     Else
                         ' Numeric values are written as the dataset's string, without passing
                         ' through PULISCI_STRINGA_PER_XML.
-                        Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<V>" & Convert.ToString(dr("Var_Value")) & "</V>" & Environment.NewLine)
+                        Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<V>" & Convert.ToString(dr("Var_Value")) & "</V>" & Environment.NewLine)
                     End If
                     LIVELLO_INDENTATURA -= 1
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUES-PHYS>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUES-PHYS>" & Environment.NewLine)
                     LIVELLO_INDENTATURA -= 1
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUE-CONT>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUE-CONT>" & Environment.NewLine)
 
                     If indice_all_interno_matrice_generale > -1 Then
                         If AppState.CalibrationGlobals.Calibrations(indice_modulo).historys.Length > indice_all_interno_matrice_generale Then
@@ -247,7 +247,7 @@ Partial Module CalibrationGridHelper
                     End If
 
                     LIVELLO_INDENTATURA -= 1
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-INSTANCE>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-INSTANCE>" & Environment.NewLine)
 
                 Next
 
@@ -276,7 +276,7 @@ Partial Module CalibrationGridHelper
                     Dim indice_all_interno_matrice_generale As Integer = -1
 
                     For kq = 1 To UBound(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY)
-                        If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq), GallaNor.OggettoDescrittoreClass).FactoryName = nome_file_factory Then
+                        If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq), CalneZa.OggettoDescrittoreClass).FactoryName = nome_file_factory Then
 
 
                             indice_all_interno_matrice_generale = kq
@@ -287,26 +287,26 @@ Partial Module CalibrationGridHelper
 
 
                     Strings_sb.Append(Environment.NewLine)
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE>" & Environment.NewLine)
                     LIVELLO_INDENTATURA += 1
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & nome_usato & "</SHORT-NAME>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & nome_usato & "</SHORT-NAME>" & Environment.NewLine)
 
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>COM_AXIS</CATEGORY>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>COM_AXIS</CATEGORY>" & Environment.NewLine)
 
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUE-CONT>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUE-CONT>" & Environment.NewLine)
                     LIVELLO_INDENTATURA += 1
 
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve"">" & PULISCI_STRINGA_PER_XML(Convert.ToString(dr("BreakPoint1_Unit"))) & "</UNIT-DISPLAY-NAME>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve"">" & PULISCI_STRINGA_PER_XML(Convert.ToString(dr("BreakPoint1_Unit"))) & "</UNIT-DISPLAY-NAME>" & Environment.NewLine)
 
 
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-ARRAYSIZE>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-ARRAYSIZE>" & Environment.NewLine)
                     LIVELLO_INDENTATURA += 1
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<V>" & Convert.ToString(dr("BreakPoint1_Count")).Trim & "</V>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<V>" & Convert.ToString(dr("BreakPoint1_Count")).Trim & "</V>" & Environment.NewLine)
                     LIVELLO_INDENTATURA -= 1
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-ARRAYSIZE>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-ARRAYSIZE>" & Environment.NewLine)
 
 
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUES-PHYS>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUES-PHYS>" & Environment.NewLine)
 
                     Dim drArray() As System.Data.DataRow = ds.Tables("CalibrationArrayDataRow").Select("ArrayIndex=" & Convert.ToString(dr("ArrayIndex")))
                     ' Only the first matching row is read. With no match, drArray(0) throws and
@@ -317,14 +317,14 @@ Partial Module CalibrationGridHelper
 
                     LIVELLO_INDENTATURA += 1
                     For c = 0 To colonne.Length - 1
-                        Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<V>" & colonne(c).Trim & "</V>" & Environment.NewLine)
+                        Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<V>" & colonne(c).Trim & "</V>" & Environment.NewLine)
                     Next
                     LIVELLO_INDENTATURA -= 1
 
 
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUES-PHYS>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUES-PHYS>" & Environment.NewLine)
                     LIVELLO_INDENTATURA -= 1
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUE-CONT>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUE-CONT>" & Environment.NewLine)
 
                     If indice_all_interno_matrice_generale > -1 Then
                         If AppState.CalibrationGlobals.Calibrations(indice_modulo).historys.Length > indice_all_interno_matrice_generale Then
@@ -333,7 +333,7 @@ Partial Module CalibrationGridHelper
                     End If
 
                     LIVELLO_INDENTATURA -= 1
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-INSTANCE>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-INSTANCE>" & Environment.NewLine)
 
                 Next
 
@@ -363,12 +363,12 @@ Partial Module CalibrationGridHelper
                     Dim indice_all_interno_matrice_generale As Integer = -1
 
                     For kq = 1 To UBound(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY)
-                        If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq), GallaNor.OggettoDescrittoreClass).FactoryName = nome_file_factory Then
+                        If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq), CalneZa.OggettoDescrittoreClass).FactoryName = nome_file_factory Then
 
 
                             ' BpVirtuali turns the curve into a VAL_BLK, which also suppresses the
                             ' axis container below.
-                            If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq), GallaNor.OggettoDescrittoreClass).BpVirtuali Then
+                            If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq), CalneZa.OggettoDescrittoreClass).BpVirtuali Then
                                 tipo_variabile = "VAL_BLK"
                             End If
                             indice_all_interno_matrice_generale = kq
@@ -379,24 +379,24 @@ Partial Module CalibrationGridHelper
 
 
                     Strings_sb.Append(Environment.NewLine)
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE>" & Environment.NewLine)
                     LIVELLO_INDENTATURA += 1
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & nome_usato & "</SHORT-NAME>" & Environment.NewLine)
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>" & tipo_variabile & "</CATEGORY>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & nome_usato & "</SHORT-NAME>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>" & tipo_variabile & "</CATEGORY>" & Environment.NewLine)
 
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUE-CONT>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUE-CONT>" & Environment.NewLine)
                     LIVELLO_INDENTATURA += 1
 
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve"">" & PULISCI_STRINGA_PER_XML(Convert.ToString(dr("Var_Unit"))) & "</UNIT-DISPLAY-NAME>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve"">" & PULISCI_STRINGA_PER_XML(Convert.ToString(dr("Var_Unit"))) & "</UNIT-DISPLAY-NAME>" & Environment.NewLine)
 
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-ARRAYSIZE>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-ARRAYSIZE>" & Environment.NewLine)
                     LIVELLO_INDENTATURA += 1
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<V>" & Convert.ToString(dr("BreakPoint1_Count")).Trim & "</V>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<V>" & Convert.ToString(dr("BreakPoint1_Count")).Trim & "</V>" & Environment.NewLine)
                     LIVELLO_INDENTATURA -= 1
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-ARRAYSIZE>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-ARRAYSIZE>" & Environment.NewLine)
 
 
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUES-PHYS>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUES-PHYS>" & Environment.NewLine)
 
                     Dim drArray() As System.Data.DataRow = ds.Tables("CalibrationArrayDataRow").Select("ArrayIndex=" & Convert.ToString(dr("ArrayIndex")))
                     ' As for shared axes: only the first matching row is used, with one V per
@@ -405,14 +405,14 @@ Partial Module CalibrationGridHelper
 
                     LIVELLO_INDENTATURA += 1
                     For c = 0 To colonne.Length - 1
-                        Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<V>" & colonne(c).Trim & "</V>" & Environment.NewLine)
+                        Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<V>" & colonne(c).Trim & "</V>" & Environment.NewLine)
                     Next
                     LIVELLO_INDENTATURA -= 1
 
 
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUES-PHYS>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUES-PHYS>" & Environment.NewLine)
                     LIVELLO_INDENTATURA -= 1
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUE-CONT>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUE-CONT>" & Environment.NewLine)
 
                     ' VAL_BLK entries get no SW-AXIS-CONTS at all.
                     If Not tipo_variabile = "VAL_BLK" Then
@@ -421,13 +421,13 @@ Partial Module CalibrationGridHelper
                         ' shared-axes loop.
                         If Convert.ToString(dr("BreakPoint1_FactoryName")) = "" Then
 
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-AXIS-CONTS>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-AXIS-CONTS>" & Environment.NewLine)
                             LIVELLO_INDENTATURA += 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-AXIS-CONT>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-AXIS-CONT>" & Environment.NewLine)
                             LIVELLO_INDENTATURA += 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>STD_AXIS</CATEGORY>" & Environment.NewLine)
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve"">" & PULISCI_STRINGA_PER_XML(Convert.ToString(dr("BreakPoint1_Unit"))) & "</UNIT-DISPLAY-NAME>" & Environment.NewLine)
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUES-PHYS>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>STD_AXIS</CATEGORY>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve"">" & PULISCI_STRINGA_PER_XML(Convert.ToString(dr("BreakPoint1_Unit"))) & "</UNIT-DISPLAY-NAME>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUES-PHYS>" & Environment.NewLine)
                             ' Curve axis points come from CalibrationArrayTopRow, and the values
                             ' come from CalibrationArrayDataRow. Both are joined to the entry
                             ' through ArrayIndex.
@@ -436,36 +436,36 @@ Partial Module CalibrationGridHelper
 
                             LIVELLO_INDENTATURA += 1
                             For c = 0 To valori.Length - 1
-                                Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<V>" & valori(c).Trim & "</V>" & Environment.NewLine)
+                                Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<V>" & valori(c).Trim & "</V>" & Environment.NewLine)
                             Next
                             LIVELLO_INDENTATURA -= 1
 
 
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUES-PHYS>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUES-PHYS>" & Environment.NewLine)
 
                             LIVELLO_INDENTATURA -= 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-AXIS-CONT>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-AXIS-CONT>" & Environment.NewLine)
                             LIVELLO_INDENTATURA -= 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-AXIS-CONTS>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-AXIS-CONTS>" & Environment.NewLine)
 
                         Else
 
 
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-AXIS-CONTS>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-AXIS-CONTS>" & Environment.NewLine)
                             LIVELLO_INDENTATURA += 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-AXIS-CONT>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-AXIS-CONT>" & Environment.NewLine)
                             LIVELLO_INDENTATURA += 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>COM_AXIS</CATEGORY>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>COM_AXIS</CATEGORY>" & Environment.NewLine)
 
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve"">" & PULISCI_STRINGA_PER_XML(Convert.ToString(dr("BreakPoint1_Unit"))) & "</UNIT-DISPLAY-NAME>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve"">" & PULISCI_STRINGA_PER_XML(Convert.ToString(dr("BreakPoint1_Unit"))) & "</UNIT-DISPLAY-NAME>" & Environment.NewLine)
 
                             ' The reference is always the axis's factory name, whatever
                             ' PrimaryKeyField picks as the SHORT-NAME of the shared axis itself.
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE-REF>" & Convert.ToString(dr("BreakPoint1_FactoryName")) & "</SW-INSTANCE-REF>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE-REF>" & Convert.ToString(dr("BreakPoint1_FactoryName")) & "</SW-INSTANCE-REF>" & Environment.NewLine)
                             LIVELLO_INDENTATURA -= 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-AXIS-CONT>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-AXIS-CONT>" & Environment.NewLine)
                             LIVELLO_INDENTATURA -= 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-AXIS-CONTS>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-AXIS-CONTS>" & Environment.NewLine)
 
                         End If
                     End If
@@ -477,7 +477,7 @@ Partial Module CalibrationGridHelper
                     End If
 
                     LIVELLO_INDENTATURA -= 1
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-INSTANCE>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-INSTANCE>" & Environment.NewLine)
 
 
                 Next
@@ -507,11 +507,11 @@ Partial Module CalibrationGridHelper
                     Dim indice_all_interno_matrice_generale As Integer = 1
 
                     For kq = 1 To UBound(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY)
-                        If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq), GallaNor.OggettoDescrittoreClass).FactoryName = nome_file_factory Then
+                        If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq), CalneZa.OggettoDescrittoreClass).FactoryName = nome_file_factory Then
 
 
                             ' BpVirtuali gives VAL_BLK here too, and that drops both axes.
-                            If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq), GallaNor.OggettoDescrittoreClass).BpVirtuali Then
+                            If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq), CalneZa.OggettoDescrittoreClass).BpVirtuali Then
                                 tipo_variabile = "VAL_BLK"
                             End If
 
@@ -524,16 +524,16 @@ Partial Module CalibrationGridHelper
 
 
                     Strings_sb.Append(Environment.NewLine)
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE>" & Environment.NewLine)
                     LIVELLO_INDENTATURA += 1
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & nome_usato & "</SHORT-NAME>" & Environment.NewLine)
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>" & tipo_variabile & "</CATEGORY>" & Environment.NewLine)
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUE-CONT>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & nome_usato & "</SHORT-NAME>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>" & tipo_variabile & "</CATEGORY>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUE-CONT>" & Environment.NewLine)
                     LIVELLO_INDENTATURA += 1
 
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve"">" & PULISCI_STRINGA_PER_XML(Convert.ToString(dr("Var_Unit"))) & "</UNIT-DISPLAY-NAME>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve"">" & PULISCI_STRINGA_PER_XML(Convert.ToString(dr("Var_Unit"))) & "</UNIT-DISPLAY-NAME>" & Environment.NewLine)
 
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUES-PHYS>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUES-PHYS>" & Environment.NewLine)
 
 
                     LIVELLO_INDENTATURA += 1
@@ -543,22 +543,22 @@ Partial Module CalibrationGridHelper
 
                     For riga = 0 To drArray.Length - 1
 
-                        Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<VG>" & Environment.NewLine)
+                        Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<VG>" & Environment.NewLine)
 
                         Dim colonne() As String = Split(Convert.ToString(drArray(riga)("Values")), ";")
 
                         LIVELLO_INDENTATURA += 1
                         For c = 0 To colonne.Length - 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<V>" & colonne(c).Trim & "</V>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<V>" & colonne(c).Trim & "</V>" & Environment.NewLine)
                         Next
                         LIVELLO_INDENTATURA -= 1
-                        Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</VG>" & Environment.NewLine)
+                        Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</VG>" & Environment.NewLine)
                     Next
 
                     LIVELLO_INDENTATURA -= 1
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUES-PHYS>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUES-PHYS>" & Environment.NewLine)
                     LIVELLO_INDENTATURA -= 1
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUE-CONT>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUE-CONT>" & Environment.NewLine)
 
 
                     If Not tipo_variabile = "VAL_BLK" Then
@@ -566,33 +566,33 @@ Partial Module CalibrationGridHelper
                         ' written inline, or both are written as references.
                         If Convert.ToString(dr("BreakPoint1_FactoryName")) = "" Then
 
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-AXIS-CONTS>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-AXIS-CONTS>" & Environment.NewLine)
                             LIVELLO_INDENTATURA += 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-AXIS-CONT>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-AXIS-CONT>" & Environment.NewLine)
                             LIVELLO_INDENTATURA += 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>STD_AXIS</CATEGORY>" & Environment.NewLine)
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve"">" & PULISCI_STRINGA_PER_XML(Convert.ToString(dr("BreakPoint1_Unit"))) & "</UNIT-DISPLAY-NAME>" & Environment.NewLine)
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUES-PHYS>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>STD_AXIS</CATEGORY>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve"">" & PULISCI_STRINGA_PER_XML(Convert.ToString(dr("BreakPoint1_Unit"))) & "</UNIT-DISPLAY-NAME>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUES-PHYS>" & Environment.NewLine)
                             Dim drArray2() As System.Data.DataRow = ds.Tables("CalibrationArrayTopRow").Select("ArrayIndex=" & Convert.ToString(dr("ArrayIndex")))
                             Dim valori() As String = Split(Convert.ToString(drArray2(0)("Values")), ";")
 
                             LIVELLO_INDENTATURA += 1
                             For c = 0 To valori.Length - 1
-                                Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<V>" & valori(c).Trim & "</V>" & Environment.NewLine)
+                                Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<V>" & valori(c).Trim & "</V>" & Environment.NewLine)
                             Next
                             LIVELLO_INDENTATURA -= 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUES-PHYS>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUES-PHYS>" & Environment.NewLine)
                             LIVELLO_INDENTATURA -= 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-AXIS-CONT>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-AXIS-CONT>" & Environment.NewLine)
 
 
                             ' This is the second map axis; its points are the RowHeader values of
                             ' the data rows.
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-AXIS-CONT>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-AXIS-CONT>" & Environment.NewLine)
                             LIVELLO_INDENTATURA += 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>STD_AXIS</CATEGORY>" & Environment.NewLine)
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve"">" & PULISCI_STRINGA_PER_XML(Convert.ToString(dr("BreakPoint2_Unit"))) & "</UNIT-DISPLAY-NAME>" & Environment.NewLine)
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUES-PHYS>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>STD_AXIS</CATEGORY>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve"">" & PULISCI_STRINGA_PER_XML(Convert.ToString(dr("BreakPoint2_Unit"))) & "</UNIT-DISPLAY-NAME>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUES-PHYS>" & Environment.NewLine)
                             LIVELLO_INDENTATURA += 1
 
                             ' This uses the same filter and the same "Index" sort as the value
@@ -600,44 +600,44 @@ Partial Module CalibrationGridHelper
                             ' one sort without the other misaligns the axis with the data.
                             Dim drArray3() As System.Data.DataRow = ds.Tables("CalibrationArrayDataRow").Select("ArrayIndex=" & Convert.ToString(dr("ArrayIndex")), "Index")
                             For riga = 0 To drArray3.Length - 1
-                                Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<V>" & Convert.ToString(drArray3(riga)("RowHeader")).Trim & "</V>" & Environment.NewLine)
+                                Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<V>" & Convert.ToString(drArray3(riga)("RowHeader")).Trim & "</V>" & Environment.NewLine)
                             Next
                             LIVELLO_INDENTATURA -= 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUES-PHYS>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUES-PHYS>" & Environment.NewLine)
                             LIVELLO_INDENTATURA -= 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-AXIS-CONT>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-AXIS-CONT>" & Environment.NewLine)
                             LIVELLO_INDENTATURA -= 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-AXIS-CONTS>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-AXIS-CONTS>" & Environment.NewLine)
 
                         Else
 
 
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-AXIS-CONTS>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-AXIS-CONTS>" & Environment.NewLine)
                             LIVELLO_INDENTATURA += 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-AXIS-CONT>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-AXIS-CONT>" & Environment.NewLine)
                             LIVELLO_INDENTATURA += 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>COM_AXIS</CATEGORY>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>COM_AXIS</CATEGORY>" & Environment.NewLine)
 
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve"">" & PULISCI_STRINGA_PER_XML(Convert.ToString(dr("BreakPoint1_Unit"))) & "</UNIT-DISPLAY-NAME>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve"">" & PULISCI_STRINGA_PER_XML(Convert.ToString(dr("BreakPoint1_Unit"))) & "</UNIT-DISPLAY-NAME>" & Environment.NewLine)
 
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE-REF>" & Convert.ToString(dr("BreakPoint1_FactoryName")) & "</SW-INSTANCE-REF>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE-REF>" & Convert.ToString(dr("BreakPoint1_FactoryName")) & "</SW-INSTANCE-REF>" & Environment.NewLine)
                             LIVELLO_INDENTATURA -= 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-AXIS-CONT>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-AXIS-CONT>" & Environment.NewLine)
 
 
                             ' The second reference takes BreakPoint2_FactoryName, although the
                             ' branch was chosen on BreakPoint1_FactoryName alone.
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-AXIS-CONT>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-AXIS-CONT>" & Environment.NewLine)
                             LIVELLO_INDENTATURA += 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>COM_AXIS</CATEGORY>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>COM_AXIS</CATEGORY>" & Environment.NewLine)
 
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve"">" & PULISCI_STRINGA_PER_XML(Convert.ToString(dr("BreakPoint2_Unit"))) & "</UNIT-DISPLAY-NAME>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve"">" & PULISCI_STRINGA_PER_XML(Convert.ToString(dr("BreakPoint2_Unit"))) & "</UNIT-DISPLAY-NAME>" & Environment.NewLine)
 
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE-REF>" & Convert.ToString(dr("BreakPoint2_FactoryName")) & "</SW-INSTANCE-REF>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE-REF>" & Convert.ToString(dr("BreakPoint2_FactoryName")) & "</SW-INSTANCE-REF>" & Environment.NewLine)
                             LIVELLO_INDENTATURA -= 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-AXIS-CONT>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-AXIS-CONT>" & Environment.NewLine)
                             LIVELLO_INDENTATURA -= 1
-                            Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-AXIS-CONTS>" & Environment.NewLine)
+                            Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-AXIS-CONTS>" & Environment.NewLine)
 
                         End If
                     End If
@@ -649,7 +649,7 @@ Partial Module CalibrationGridHelper
                     End If
 
                     LIVELLO_INDENTATURA -= 1
-                    Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-INSTANCE>" & Environment.NewLine)
+                    Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-INSTANCE>" & Environment.NewLine)
 
                 Next
 
@@ -658,11 +658,11 @@ Partial Module CalibrationGridHelper
                 For fw = 1 To UBound(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY)
                     ' Only the first type-10 descriptor is exported. Its value is the
                     ' FirmwareVersion argument, not a value read from the dataset.
-                    If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(fw), GallaNor.OggettoDescrittoreClass).tipo = 10 Then
+                    If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(fw), CalneZa.OggettoDescrittoreClass).tipo = 10 Then
 
-                        Dim nome_file_factory As String = CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(fw), GallaNor.OggettoDescrittoreClass).FactoryName
-                        Dim nome_file_var As String = CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(fw), GallaNor.OggettoDescrittoreClass).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1).Trim
-                        Dim nome_file_ASAP As String = CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(fw), GallaNor.OggettoDescrittoreClass).ASAPName.Trim
+                        Dim nome_file_factory As String = CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(fw), CalneZa.OggettoDescrittoreClass).FactoryName
+                        Dim nome_file_var As String = CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(fw), CalneZa.OggettoDescrittoreClass).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1).Trim
+                        Dim nome_file_ASAP As String = CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(fw), CalneZa.OggettoDescrittoreClass).ASAPName.Trim
 
                         Dim nome_usato As String = ""
                         Select Case AppState.CalibrationGlobals.PrimaryKeyField
@@ -679,30 +679,30 @@ Partial Module CalibrationGridHelper
 
 
                         Strings_sb.Append(Environment.NewLine)
-                        Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE>" & Environment.NewLine)
+                        Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-INSTANCE>" & Environment.NewLine)
                         LIVELLO_INDENTATURA += 1
-                        Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & nome_usato & "</SHORT-NAME>" & Environment.NewLine)
+                        Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SHORT-NAME>" & nome_usato & "</SHORT-NAME>" & Environment.NewLine)
 
-                        Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>VALUE</CATEGORY>" & Environment.NewLine)
+                        Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<CATEGORY>VALUE</CATEGORY>" & Environment.NewLine)
 
-                        Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUE-CONT>" & Environment.NewLine)
+                        Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUE-CONT>" & Environment.NewLine)
                         LIVELLO_INDENTATURA += 1
 
-                        Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve""></UNIT-DISPLAY-NAME>" & Environment.NewLine)
-                        Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUES-PHYS>" & Environment.NewLine)
+                        Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<UNIT-DISPLAY-NAME xml:space="" preserve""></UNIT-DISPLAY-NAME>" & Environment.NewLine)
+                        Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<SW-VALUES-PHYS>" & Environment.NewLine)
                         LIVELLO_INDENTATURA += 1
-                        Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "<V>" & FirmwareVersion.ToString & "</V>" & Environment.NewLine)
+                        Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "<V>" & FirmwareVersion.ToString & "</V>" & Environment.NewLine)
                         LIVELLO_INDENTATURA -= 1
-                        Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUES-PHYS>" & Environment.NewLine)
+                        Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUES-PHYS>" & Environment.NewLine)
                         LIVELLO_INDENTATURA -= 1
-                        Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUE-CONT>" & Environment.NewLine)
+                        Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-VALUE-CONT>" & Environment.NewLine)
 
                         If AppState.CalibrationGlobals.Calibrations(indice_modulo).historys.Length > fw Then
                             Strings_sb.Append(AppState.CalibrationGlobals.Calibrations(indice_modulo).historys(fw).GetXMLString(tabbi(LIVELLO_INDENTATURA)))
                         End If
 
                         LIVELLO_INDENTATURA -= 1
-                        Strings_sb.Append(GallaNor.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-INSTANCE>" & Environment.NewLine)
+                        Strings_sb.Append(CalneZa.StringModule.tabbi(LIVELLO_INDENTATURA) & "</SW-INSTANCE>" & Environment.NewLine)
 
                         Exit For
                     End If

@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 Imports TalvaLor
 Imports ECTCheckSumProvider
 Imports DorroLio
@@ -61,8 +61,8 @@ Partial Module CalibrationGridHelper
             Next
         End If
 
-        Dim nameDescriptor As OggettoDescrittoreClassFromDatabase      'descrittore del nome
-        nameDescriptor = New OggettoDescrittoreClassFromDatabase
+        Dim nameDescriptor As OggettoDescrittoreClass      'descrittore del nome
+        nameDescriptor = New OggettoDescrittoreClass
 
         ' Nothing here means the table has no name field, so the header is never rewritten.
         nameDescriptor = FindType50Object(calIndex)
@@ -144,8 +144,8 @@ Partial Module CalibrationGridHelper
         checksumValue = 0
         ReDim checksumBytes(-1)
 
-        Dim checksumDescriptor As OggettoDescrittoreClassFromDatabase
-        checksumDescriptor = New OggettoDescrittoreClassFromDatabase
+        Dim checksumDescriptor As OggettoDescrittoreClass
+        checksumDescriptor = New OggettoDescrittoreClass
         checksumDescriptor = FindType10Object(calIndex)
 
         If Not checksumDescriptor Is Nothing Then
@@ -411,7 +411,7 @@ Partial Module CalibrationGridHelper
                 CalibrationGlobals.CalibrationMenus(calIndex).DATA_LABEL.Text = CalibrationGlobals.Calibrations(calIndex).FormattaData(calDate) + " " + calTime
             End If
 
-            Dim loadedDescriptor As New OggettoDescrittoreClassFromDatabase
+            Dim loadedDescriptor As New OggettoDescrittoreClass
             Dim chkStored As Integer
             Dim chkCalculated As Integer
             ' Reads the checksum back from the in-memory table, which the Table type has just

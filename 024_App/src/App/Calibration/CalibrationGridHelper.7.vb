@@ -1,5 +1,5 @@
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
 Imports GallaNor.Letti
 Imports ECTCheckSumProvider
 Imports AppState
@@ -15,7 +15,7 @@ Partial Module CalibrationGridHelper
         Return value.ToString.PadLeft(totchar, Chr(32))
     End Function
 
-	Public Sub ShowChecksumLabels(ByVal d As Integer, ByVal t_kp_dato As GallaNor.OggettoDescrittoreClassFromDatabase, ByVal check_sum_val_calc As Int32, ByVal check_sum_val_read As Int32)
+	Public Sub ShowChecksumLabels(ByVal d As Integer, ByVal t_kp_dato As CalneZa.OggettoDescrittoreClass, ByVal check_sum_val_calc As Int32, ByVal check_sum_val_read As Int32)
         ' Without a descriptor, the text is cleared and both labels are hidden.
         If t_kp_dato Is Nothing Then
             CalibrationGlobals.CalibrationMenus(d).CHECKSUM_LABEL.Text = ""
@@ -36,7 +36,7 @@ Partial Module CalibrationGridHelper
 	''' Finds the checksum descriptor, reads the stored checksum and recomputes it. The results are
 	''' returned through the ByRef arguments. With no descriptor, both values stay as passed in.
 	''' </summary>
-	Public Sub LoadAndVerifyChecksum(ByVal d As Integer, ByRef t_kp_dato As GallaNor.OggettoDescrittoreClassFromDatabase, ByRef check_sum_val_calc As Int32, ByRef check_sum_val_read As Int32, Optional ByVal checksum_error_msgbox As Boolean = False)
+	Public Sub LoadAndVerifyChecksum(ByVal d As Integer, ByRef t_kp_dato As CalneZa.OggettoDescrittoreClass, ByRef check_sum_val_calc As Int32, ByRef check_sum_val_read As Int32, Optional ByVal checksum_error_msgbox As Boolean = False)
 		'qui dovrebbe stare t_out
 
 		t_kp_dato = FindType10Object(d)
@@ -100,7 +100,7 @@ Partial Module CalibrationGridHelper
 	''' Nothing is written when there is no descriptor or when the computed and read values already
 	''' match.
 	''' </summary>
-	Public Sub WriteChecksumPage(ByVal d As Integer, ByVal t_kp_dato As GallaNor.OggettoDescrittoreClassFromDatabase, ByVal check_sum_val_calc As Int32, ByRef check_sum_val_read As Int32)
+	Public Sub WriteChecksumPage(ByVal d As Integer, ByVal t_kp_dato As CalneZa.OggettoDescrittoreClass, ByVal check_sum_val_calc As Int32, ByRef check_sum_val_read As Int32)
 		'qui dovrebbe stare t_in
 		'solo online ok
 		'se la CONFERMA ALLA FINE è positiva scrive in mula il checksum corretto

@@ -1,5 +1,5 @@
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
 Imports RemoteDeviceManagementInterface
 Imports DorroLio
 
@@ -14,7 +14,7 @@ Partial Module CalibrationGridHelper
     Public Sub LoadCalibrationTable3(ByVal indiceFinestra As Integer, ByVal IndiceCalibrazione As Integer)
 
 
-        Dim prima_add_in_simboli As New GallaNor.AddressS
+        Dim prima_add_in_simboli As New CalneZa.AddressS
         Dim ind As Int32
         Dim lunghezza_swname As Int32
         Dim resp As MsgBoxResult
@@ -152,7 +152,7 @@ Partial Module CalibrationGridHelper
                 If Not AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.IndirizzoAssolutoInizioTab1.IsOK Then
                     CalibrationUi.CalibrationStateReset.ResetCalibrationMenu(AppState.CalibrationGlobals.CalibrationMenus(indiceFinestra))
                     _dataset.Dispose()
-                    AppState.CalibrationGlobals.Calibrations(indiceFinestra).BRISATIXCommObj.MessaggioProblemaComunicazione(Parola_per_classe_Utility_passata_a_componente, CalibrationEditor.ApplicationModule.CalibrationDataSet, AppState.CalibrationGlobals.LanguageId, GallaNor.EvneZa.VoceDiDatabaseMenu(CalibrationEditor.ApplicationModule.CalibrationDataSet, "CommunicationErrorMessages", "DETAILED_ERROR_FirstCalibration_Address", AppState.CalibrationGlobals.LanguageCode, Nothing), False)
+                    AppState.CalibrationGlobals.Calibrations(indiceFinestra).BRISATIXCommObj.MessaggioProblemaComunicazione(Parola_per_classe_Utility_passata_a_componente, CalibrationEditor.ApplicationModule.CalibrationDataSet, AppState.CalibrationGlobals.LanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(CalibrationEditor.ApplicationModule.CalibrationDataSet, "CommunicationErrorMessages", "DETAILED_ERROR_FirstCalibration_Address", AppState.CalibrationGlobals.LanguageCode, Nothing), False)
                     CalibrationFiles.CalibrationLoader.ResetCalibrationView(indiceFinestra)
                     Exit Sub
                 End If
@@ -237,7 +237,7 @@ Partial Module CalibrationGridHelper
 
 
                 AppState.CalibrationGlobals.Calibrations(indiceFinestra).Parola_richiesta = AppState.CalibrationGlobals.Calibrations(indiceFinestra).BRISATIXCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(InsiemeEditabili(ind - 1), _
-                             Parola_per_classe_Utility_passata_a_componente, GallaNor.EvneZa.ContenutoCampoStpp(ContenutoCampo1Passata), ContenutoCampoAkPassata <> "", _
+                             Parola_per_classe_Utility_passata_a_componente, CalneZa.EvneZa.ContenutoCampoStpp(ContenutoCampo1Passata), ContenutoCampoAkPassata <> "", _
                              AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.IndirizzoAssolutoWwTab1)
 
                 ' The flag-area address is needed only when a password is requested. Without a
@@ -284,7 +284,7 @@ Partial Module CalibrationGridHelper
                         ' that is reported for calibration 1 and this table.
                         If bitmask Then
 
-                            GallaNor.ProcessAndWindowModule.CalibrationPasswordHasChanged(1, IndiceCalibrazione, AppWindowState.CalibrationProgressMonitor.GetProgressState())
+                            CalneZa.ProcessAndWindowModule.CalibrationPasswordHasChanged(1, IndiceCalibrazione, AppWindowState.CalibrationProgressMonitor.GetProgressState())
 
                         End If
                     Else
@@ -304,15 +304,15 @@ Partial Module CalibrationGridHelper
                 ' Load only when no password is needed or the check above passed.
                 If (Not AppState.CalibrationGlobals.Calibrations(indiceFinestra).Parola_richiesta) Or IndirizzoAssoluto Then
 
-                    Dim IndirizzoAssolutoUaByte1 As New GallaNor.AddressS
+                    Dim IndirizzoAssolutoUaByte1 As New CalneZa.AddressS
                     IndirizzoAssolutoUaByte1 = AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.Clone
 
                     IndirizzoAssolutoUb = False
-                    Dim IndirizzoAssolutoUa As New GallaNor.AddressS
+                    Dim IndirizzoAssolutoUa As New CalneZa.AddressS
                     IndirizzoAssolutoUa = AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.Clone
 
 
-                    Dim ogg As New GallaNor.OggettoDescrittoreClassFromDatabase
+                    Dim ogg As New CalneZa.OggettoDescrittoreClass
 
                     'ATTENZIONE!!!!!!!!!!!!!!!!!!!!!!!!!!!!
                     'In Memory_Map gli elementi sopra di byte non possono avere dimensioni diverse da 1
@@ -359,7 +359,7 @@ Partial Module CalibrationGridHelper
 
                     ' The text read, or the table number, is split into name, date and time. These
                     ' fill the labels once the table is open.
-                    GallaNor.BriraLix.IsolaPartiNomeTabella(indicelocale, NomeLetto, DataLetta, OraLetta)
+                    CalneZa.BriraLix.IsolaPartiNomeTabella(indicelocale, NomeLetto, DataLetta, OraLetta)
                     NomeTab = Trim(indicelocale) & ".TAB"
 
                     AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.Devicename = Parola_per_classe_Utility_passata_a_componente
@@ -411,7 +411,7 @@ Partial Module CalibrationGridHelper
 
                         Dim local_add_Byte_1 As Int32
                         Dim local_add_Byte_2 As Int32
-                        Dim obh_cm As New GallaNor.OggettoDescrittoreClassFromDatabase
+                        Dim obh_cm As New CalneZa.OggettoDescrittoreClass
                         ' The checksum is read into obh_cm and the two byte addresses first,
                         ' because the labels are drawn from them next.
                         LoadAndVerifyChecksum(indiceFinestra, obh_cm, local_add_Byte_1, local_add_Byte_2, False)

@@ -5,9 +5,9 @@ Imports System.IO.Ports
 Imports System.ComponentModel
 Imports TalvaLor.EvneZa
 Imports GallaNor.AddressSModule
-Imports GallaNor.EvneZa
-Imports GallaNor.BriraLix
-Imports GallaNor
+Imports CalneZa.EvneZa
+Imports CalneZa.BriraLix
+Imports CalneZa
 Imports System.Security.Cryptography
 Imports DorroLio
 Imports DorroLio.ZenbeDor
@@ -171,7 +171,7 @@ Partial Module CalibrationGridHelper
 				' from the selected one.
 				CalibrationGlobals.Calibrations(NumeroDaCalibrare).Parola_richiesta =
 					CalibrationGlobals.Calibrations(NumeroDaCalibrare).ECTCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(editableExportableRows(0), devicename,
-																				   GallaNor.EvneZa.ContenutoCampoStpp(byteStartAddressEepromString),
+																				   CalneZa.EvneZa.ContenutoCampoStpp(byteStartAddressEepromString),
 																				   mappaElencoContenutoCampoperAperturaMappa <> "",
 																				   CalibrationGlobals.Calibrations(NumeroDaCalibrare).BasicCalibrationInfo.IndirizzoAssolutoWwTab1)
 
@@ -202,7 +202,7 @@ Partial Module CalibrationGridHelper
 						' password is reported only after the map is open.
 						CalibrationGlobals.Calibrations(NumeroDaCalibrare).ECTCommObj.ApriMappa(devicename, mappaElencoContenutoCampoperAperturaMappa, n, CalibrationEditorModule.IsOnline)
 						If PasswordHasChanged Then
-							GallaNor.ProcessAndWindowModule.CalibrationPasswordHasChanged(CalibrationTypeEnum.EditorCalibration, n, CalibrationProgressMonitor.UserCalibrationRoleIndex())
+							CalneZa.ProcessAndWindowModule.CalibrationPasswordHasChanged(CalibrationTypeEnum.EditorCalibration, n, CalibrationProgressMonitor.UserCalibrationRoleIndex())
 						End If
 					Else
 						If DefaultPasswordInUse Then
@@ -259,7 +259,7 @@ Partial Module CalibrationGridHelper
 				AddressTemp = CType(CalibrationGlobals.Calibrations(NumeroDaCalibrare).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.Clone, AddressS) 'indirizzo della tabella
 				Dim BitmaskReadOnlyAddres As New AddressS
 				BitmaskReadOnlyAddres = CType(CalibrationGlobals.Calibrations(NumeroDaCalibrare).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.Clone, AddressS) 'indirizzo della tabella
-				Dim OggettoDescrittore As New OggettoDescrittoreClassFromDatabase
+				Dim OggettoDescrittore As New OggettoDescrittoreClass
 
 				If DescriptorLookup.FindDescriptor(dtXMLDOC_DOCUMENT, CalibrationTypeEnum.EditorCalibration, NumeroDaCalibrare, AddressTemp, OggettoDescrittore, ErroreLetturaDescrittore) Then
 
@@ -358,7 +358,7 @@ Partial Module CalibrationGridHelper
 
 					CalibrationLoader.SetInputsReadOnly(NumeroDaCalibrare)
 
-					Dim descrittoreChecksum As New OggettoDescrittoreClassFromDatabase
+					Dim descrittoreChecksum As New OggettoDescrittoreClass
 					' The checksum must be loaded and verified before its labels are shown,
 					' because ShowChecksumLabels uses the values filled in here.
 					LoadAndVerifyChecksum(NumeroDaCalibrare, descrittoreChecksum, checksumLetto, checksumCalcolato, False)

@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 
 Namespace App.Calibration
 Partial Module CalibrationGridHelper

@@ -4,7 +4,7 @@ Imports ECTCheckSumProvider
 Imports DevComponents.DotNetBar
 Imports DevComponents
 Imports System.IO
-Imports GallaNor
+Imports CalneZa
 Imports DevComponents.AdvTree
 Imports ECTSCLibrary2
 Imports Calibration.Comparison
@@ -18,7 +18,7 @@ Partial Module CalibrationGridHelper
     Public ShowHiddenNodes As Boolean = True
 
 
-    Public Function ReadSampleArray(ByVal calIndex As Integer, ByRef descriptor As GallaNor.OggettoDescrittoreClassFromDatabase, ByRef values As Short(), _
+    Public Function ReadSampleArray(ByVal calIndex As Integer, ByRef descriptor As CalneZa.OggettoDescrittoreClass, ByRef values As Short(), _
                                 ByVal deviceKey As String,
                                 ByVal deviceSerial As ULong, _
                                 ByVal count As Integer, _
@@ -53,7 +53,7 @@ Partial Module CalibrationGridHelper
     End Function
     Public Function ReadPackedValue( _
                       ByVal calIndex As Integer, _
-                      ByRef descriptor As GallaNor.OggettoDescrittoreClassFromDatabase, _
+                      ByRef descriptor As CalneZa.OggettoDescrittoreClass, _
                       ByVal address As Integer, _
                       ByVal deviceKey As String,
                       ByVal deviceSerial As ULong, _
@@ -168,7 +168,7 @@ Partial Module CalibrationGridHelper
     End Function
 
 
-    Public Sub BuildNodeCells(ByVal objectIndex As Integer, ByRef descriptor As GallaNor.OggettoDescrittoreClassFromDatabase, _
+    Public Sub BuildNodeCells(ByVal objectIndex As Integer, ByRef descriptor As CalneZa.OggettoDescrittoreClass, _
                               ByRef node As Node, _
                               ByVal suffix As String, _
                               ByVal typeLabel As String, _

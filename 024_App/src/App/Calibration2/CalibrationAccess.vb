@@ -12,7 +12,7 @@ Namespace App.Calibration2
                                    ByVal strSheetErrName As String, _
                                    ByVal intNum As Integer, _
                                    ByVal strRange As String, _
-                                   ByVal start As GallaNor.AddressS, _
+                                   ByVal start As CalneZa.AddressS, _
                                    ByRef ReplacePar As Boolean, _
                                    ByVal DefaultValue As Boolean) As Boolean
             Dim bolProcessed As Boolean = True
@@ -41,7 +41,7 @@ Namespace App.Calibration2
                                AppState2.CalibrationEditorModule.IsOnline)
             ' The change is reported even when opening the map failed.
             If bolChanged Then
-                GallaNor.ProcessAndWindowModule.CalibrationPasswordHasChanged( _
+                CalneZa.ProcessAndWindowModule.CalibrationPasswordHasChanged( _
                     AppState.CalibrationGlobals.Calibrations(Idx).BasicCalibrationInfo.DescriptorCategory, intNum, _
                     AppWindowState.CalibrationProgressMonitor.GetCalibrationState())
             End If

@@ -3,8 +3,8 @@ Imports AppState
 Imports CalibrationEditor2
 Imports DescriptorReader.DescriptorLookup
 Imports DevComponents.AdvTree
-Imports GallaNor
-Imports GallaNor.ECTConst
+Imports CalneZa
+Imports CalneZa.ECTConst
 
 Namespace Calibration.Comparison
 Partial Module ComparisonHelpers

@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 
 Namespace Calibration.Comparison
 Partial Module ComparisonHelpers
@@ -154,7 +154,7 @@ Partial Module ComparisonHelpers
                         ' LanguageId is shifted by one to index DisplayIdentifierOggetto. The cast
                         ' throws InvalidCastException if the element is not an
                         ' OggettoDescrittoreClass.
-                        key = Trim(CType(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex), GallaNor.OggettoDescrittoreClass).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1))
+                        key = Trim(CType(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex), CalneZa.OggettoDescrittoreClass).DisplayIdentifierOggetto(AppState.CalibrationGlobals.LanguageId + 1))
                         If key.Length > 0 Then
                             Dim foundIndex As Integer
                             If AppState.CalibrationGlobals.Calibrations(compareIndex).DisplayIdentifierDictionary.TryGetValue(key, foundIndex) Then Return foundIndex
@@ -323,18 +323,18 @@ Partial Module ComparisonHelpers
                 ' leaves result True.
                 lastOffset = AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex).lunghezza_in_bytes.QByte - 1
                 AppState.CalibrationGlobals.Calibrations(calIndex).AreeDiMemoriaPerXYZ(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex), areaStart1, areaEnd1, areaStart2, areaEnd2, areaStart3, areaEnd3, areaStart4, areaEnd4)
-                If CType(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex), GallaNor.OggettoDescrittoreClass).tipo = 9 Then
+                If CType(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex), CalneZa.OggettoDescrittoreClass).tipo = 9 Then
                     ' A type 9 object is handled as a single step at offset 0.
                     varStep = 1
                     lastOffset = 0
                 Else
                     ' Otherwise there is one step per variable. For example, 8 bytes with
                     ' BytesSingolaVar 2 gives offsets 0, 2, 4 and 6.
-                    varStep = CType(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex), GallaNor.OggettoDescrittoreClass).BytesSingolaVar
+                    varStep = CType(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex), CalneZa.OggettoDescrittoreClass).BytesSingolaVar
                 End If
                 ' Type 6 objects, and compare modes 3 and 5, compare raw samples instead of
                 ' scaled, formatted values.
-                If CType(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex), GallaNor.OggettoDescrittoreClass).tipo = 6 Or compareMode = 3 Or compareMode = 5 Then
+                If CType(AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex), CalneZa.OggettoDescrittoreClass).tipo = 6 Or compareMode = 3 Or compareMode = 5 Then
 
                     If Not App.Calibration.CalibrationGridHelper.ReadSampleArray(calIndex, AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex), samples1, AppState.CalibrationGlobals.Calibrations(calIndex).BasicCalibrationInfo.Devicename, AppState.CalibrationGlobals.Calibrations(calIndex).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex).lunghezza_in_bytes.QByte, True, AppState.CalibrationGlobals.Calibrations(calIndex).Tabella_array_0based) Then
                         'error device value cannot be ignored
@@ -383,7 +383,7 @@ Partial Module ComparisonHelpers
                         With AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex)
                             ' Each side uses its own row format, so the two calibrations are
                             ' compared as they would be displayed.
-                            format1 = CType(.riga(rowIndex), GallaNor.RigaClass).Format
+                            format1 = CType(.riga(rowIndex), CalneZa.RigaClass).Format
                             If App.Calibration.CalibrationGridHelper.ReadObjectBytes(calIndex, AppState.CalibrationGlobals.Calibrations(calIndex).OGGETTI_ARRAY(objIndex), buffer, .byte_inizio.QByte + byteOffset) Then
                                 If .tipo = 9 Then
                                     rawValue1 = buffer(0)
@@ -402,7 +402,7 @@ Partial Module ComparisonHelpers
 
                         '**********************************
                         With AppState.CalibrationGlobals.Calibrations(compareIndex).OGGETTI_ARRAY(foundIndex)
-                            format2 = CType(.riga(rowIndex), GallaNor.RigaClass).Format
+                            format2 = CType(.riga(rowIndex), CalneZa.RigaClass).Format
                             If App.Calibration.CalibrationGridHelper.ReadObjectBytes(compareIndex, AppState.CalibrationGlobals.Calibrations(compareIndex).OGGETTI_ARRAY(foundIndex), buffer, .byte_inizio.QByte + byteOffset) Then
                                 If .tipo = 9 Then
                                     rawValue2 = buffer(0)
@@ -430,7 +430,7 @@ Partial Module ComparisonHelpers
                         ' Values are compared as formatted text with leading and trailing zeros
                         ' removed, so doubles that format to the same string count as equal.
                         ' vbBinaryCompare makes the comparison case-sensitive.
-                        If StrComp(GallaNor.StringModule.TOGLI_ZERI_INIZIALI_E_FINALI(GallaNor.StringModule.FORMATTA_VALORE(value1, format1)), GallaNor.StringModule.TOGLI_ZERI_INIZIALI_E_FINALI(GallaNor.StringModule.FORMATTA_VALORE(value2, format2)), vbBinaryCompare) <> 0 Or Not valuesOk Then
+                        If StrComp(CalneZa.StringModule.TOGLI_ZERI_INIZIALI_E_FINALI(CalneZa.StringModule.FORMATTA_VALORE(value1, format1)), CalneZa.StringModule.TOGLI_ZERI_INIZIALI_E_FINALI(CalneZa.StringModule.FORMATTA_VALORE(value2, format2)), vbBinaryCompare) <> 0 Or Not valuesOk Then
                             result = False
                             Exit For
                         End If

@@ -1,6 +1,6 @@
 #Region "Imports"
 
-Imports GallaNor
+Imports CalneZa
 Imports DorroLio
 Imports DevComponents.DotNetBar
 Imports RemoteDeviceManagementInterface
@@ -675,8 +675,8 @@ Partial Module ComparisonHelpers
                     ' Axis points are read and converted with the shared axis descriptor's own
                     ' position, size, scaling and sign, not with this object's. Each point
                     ' advances by xAxis.BytesSingolaVar bytes.
-                    Dim xAxis As OggettoDescrittoreClassFromDatabase = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp1SharedAxes_Index)
-                    Dim compareXAxis As OggettoDescrittoreClassFromDatabase = Calibrations(Index).OGGETTI_ARRAY(Calibrations(CompareIndex).OGGETTI_ARRAY(K1).Bp1SharedAxes_Index)
+                    Dim xAxis As OggettoDescrittoreClass = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp1SharedAxes_Index)
+                    Dim compareXAxis As OggettoDescrittoreClass = Calibrations(Index).OGGETTI_ARRAY(Calibrations(CompareIndex).OGGETTI_ARRAY(K1).Bp1SharedAxes_Index)
                     byteCounter = 0
                     For xaxeL As Integer = 0 To xAxis.Bp1Count - 1
                         If Not (CalibrationGridHelper.ReadPackedValue(Index, xAxis,
@@ -708,10 +708,10 @@ Partial Module ComparisonHelpers
                 Dim yRawValue As ULong
                 Dim readFlag As Boolean
                 Dim byteCounter As Integer
-                Dim xAxis As OggettoDescrittoreClassFromDatabase = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp1SharedAxes_Index)
-                Dim yAxis As OggettoDescrittoreClassFromDatabase = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp2SharedAxes_Index)
-                Dim compareXAxis As OggettoDescrittoreClassFromDatabase = Calibrations(CompareIndex).OGGETTI_ARRAY(Calibrations(CompareIndex).OGGETTI_ARRAY(K1).Bp1SharedAxes_Index)
-                Dim compareYAxis As OggettoDescrittoreClassFromDatabase = Calibrations(CompareIndex).OGGETTI_ARRAY(Calibrations(CompareIndex).OGGETTI_ARRAY(K1).Bp2SharedAxes_Index)
+                Dim xAxis As OggettoDescrittoreClass = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp1SharedAxes_Index)
+                Dim yAxis As OggettoDescrittoreClass = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp2SharedAxes_Index)
+                Dim compareXAxis As OggettoDescrittoreClass = Calibrations(CompareIndex).OGGETTI_ARRAY(Calibrations(CompareIndex).OGGETTI_ARRAY(K1).Bp1SharedAxes_Index)
+                Dim compareYAxis As OggettoDescrittoreClass = Calibrations(CompareIndex).OGGETTI_ARRAY(Calibrations(CompareIndex).OGGETTI_ARRAY(K1).Bp2SharedAxes_Index)
                 With Calibrations(Index).OGGETTI_ARRAY(AxeX)
                     byteCounter = 0
                     For xaxeL As Integer = 0 To xAxis.Bp1Count - 1
@@ -763,8 +763,8 @@ Partial Module ComparisonHelpers
                 Dim axisRawValue As ULong
                 Dim readFlag As Boolean
                 Dim byteCounter As Integer
-                Dim xAxis As OggettoDescrittoreClassFromDatabase = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp1SharedAxes_Index)
-                Dim compareXAxis As OggettoDescrittoreClassFromDatabase = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp1SharedAxes_Index)
+                Dim xAxis As OggettoDescrittoreClass = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp1SharedAxes_Index)
+                Dim compareXAxis As OggettoDescrittoreClass = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp1SharedAxes_Index)
                 With Calibrations(Index).OGGETTI_ARRAY(AxeX)
                     byteCounter = 0
                     For xaxeL As Integer = 0 To xAxis.Bp1Count - 1
@@ -802,10 +802,10 @@ Partial Module ComparisonHelpers
                 Dim yRawValue As ULong
                 Dim readFlag As Boolean
                 Dim byteCounter As Integer
-                Dim xAxis As OggettoDescrittoreClassFromDatabase = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp1SharedAxes_Index)
-                Dim yAxis As OggettoDescrittoreClassFromDatabase = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp2SharedAxes_Index)
-                Dim compareXAxis As OggettoDescrittoreClassFromDatabase = Calibrations(CompareIndex).OGGETTI_ARRAY(Calibrations(CompareIndex).OGGETTI_ARRAY(K1).Bp1SharedAxes_Index)
-                Dim compareYAxis As OggettoDescrittoreClassFromDatabase = Calibrations(CompareIndex).OGGETTI_ARRAY(Calibrations(CompareIndex).OGGETTI_ARRAY(K1).Bp2SharedAxes_Index)
+                Dim xAxis As OggettoDescrittoreClass = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp1SharedAxes_Index)
+                Dim yAxis As OggettoDescrittoreClass = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp2SharedAxes_Index)
+                Dim compareXAxis As OggettoDescrittoreClass = Calibrations(CompareIndex).OGGETTI_ARRAY(Calibrations(CompareIndex).OGGETTI_ARRAY(K1).Bp1SharedAxes_Index)
+                Dim compareYAxis As OggettoDescrittoreClass = Calibrations(CompareIndex).OGGETTI_ARRAY(Calibrations(CompareIndex).OGGETTI_ARRAY(K1).Bp2SharedAxes_Index)
                 With Calibrations(Index).OGGETTI_ARRAY(AxeX)
                     byteCounter = 0
                     For xaxeL As Integer = 0 To xAxis.Bp1Count - 1
@@ -860,8 +860,8 @@ Partial Module ComparisonHelpers
                 Dim axisRawValue As ULong
                 Dim readFlag As Boolean
                 Dim byteCounter As Integer
-                Dim xAxis As OggettoDescrittoreClassFromDatabase = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp1SharedAxes_Index)
-                Dim compareXAxis As OggettoDescrittoreClassFromDatabase = Calibrations(Index).OGGETTI_ARRAY(Calibrations(CompareIndex).OGGETTI_ARRAY(K1).Bp1SharedAxes_Index)
+                Dim xAxis As OggettoDescrittoreClass = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp1SharedAxes_Index)
+                Dim compareXAxis As OggettoDescrittoreClass = Calibrations(Index).OGGETTI_ARRAY(Calibrations(CompareIndex).OGGETTI_ARRAY(K1).Bp1SharedAxes_Index)
                 With Calibrations(Index).OGGETTI_ARRAY(AxeX)
                     For xaxeL As Integer = 0 To xAxis.Bp1Count - 1
                         If Not (CalibrationGridHelper.ReadPackedValue(Index, xAxis,
@@ -892,10 +892,10 @@ Partial Module ComparisonHelpers
                 Dim yRawValue As ULong
                 Dim readFlag As Boolean
                 Dim byteCounter As Integer
-                Dim xAxis As OggettoDescrittoreClassFromDatabase = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp1SharedAxes_Index)
-                Dim yAxis As OggettoDescrittoreClassFromDatabase = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp2SharedAxes_Index)
-                Dim compareXAxis As OggettoDescrittoreClassFromDatabase = Calibrations(CompareIndex).OGGETTI_ARRAY(Calibrations(CompareIndex).OGGETTI_ARRAY(K1).Bp1SharedAxes_Index)
-                Dim compareYAxis As OggettoDescrittoreClassFromDatabase = Calibrations(CompareIndex).OGGETTI_ARRAY(Calibrations(CompareIndex).OGGETTI_ARRAY(K1).Bp2SharedAxes_Index)
+                Dim xAxis As OggettoDescrittoreClass = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp1SharedAxes_Index)
+                Dim yAxis As OggettoDescrittoreClass = Calibrations(Index).OGGETTI_ARRAY(Calibrations(Index).OGGETTI_ARRAY(AxeX).Bp2SharedAxes_Index)
+                Dim compareXAxis As OggettoDescrittoreClass = Calibrations(CompareIndex).OGGETTI_ARRAY(Calibrations(CompareIndex).OGGETTI_ARRAY(K1).Bp1SharedAxes_Index)
+                Dim compareYAxis As OggettoDescrittoreClass = Calibrations(CompareIndex).OGGETTI_ARRAY(Calibrations(CompareIndex).OGGETTI_ARRAY(K1).Bp2SharedAxes_Index)
                 With Calibrations(Index).OGGETTI_ARRAY(AxeX)
                     byteCounter = 0
                     For xaxeL As Integer = 0 To xAxis.Bp1Count - 1

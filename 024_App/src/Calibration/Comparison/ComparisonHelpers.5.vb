@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 Imports AppState
 
 Namespace Calibration.Comparison
@@ -25,16 +25,16 @@ Partial Module ComparisonHelpers
         Else
             'La compare può essere fatta solo se siamo stati in grado di stabilire una corrispondenza con la calibrazione di confronto
 
-            If (CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex), GallaNor.OggettoDescrittoreClass).Compare_Stabile = True And Not CmdTypeClass) Then
+            If (CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).Compare_Stabile = True And Not CmdTypeClass) Then
                 ' Reuses the stored result. Passing CmdTypeClass = True skips this cache and
                 ' forces a fresh comparison.
-                Compare_indice_oggetto_finestra_confronto = CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex), GallaNor.OggettoDescrittoreClass).Compare_indice_oggetto_finestra_confronto
-                CompareResult = CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex), GallaNor.OggettoDescrittoreClass).Compare_Uguale
+                Compare_indice_oggetto_finestra_confronto = CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).Compare_indice_oggetto_finestra_confronto
+                CompareResult = CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).Compare_Uguale
             Else
 
                 ' Types 50, 51 and 52 always count as equal and leave the index at -1. Types not
                 ' listed also keep True and -1.
-                Select Case CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex), GallaNor.OggettoDescrittoreClass).tipo
+                Select Case CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).tipo
                     Case 50
                         CompareResult = True
 
@@ -56,9 +56,9 @@ Partial Module ComparisonHelpers
                 ' A result is cached only when a counterpart was found. Objects with no
                 ' counterpart, including types 50 to 52, are recomputed on every call.
                 If Compare_indice_oggetto_finestra_confronto > -1 Then
-                    CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex), GallaNor.OggettoDescrittoreClass).Compare_Stabile = True
-                    CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex), GallaNor.OggettoDescrittoreClass).Compare_Uguale = CompareResult
-                    CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex), GallaNor.OggettoDescrittoreClass).Compare_indice_oggetto_finestra_confronto = Compare_indice_oggetto_finestra_confronto
+                    CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).Compare_Stabile = True
+                    CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).Compare_Uguale = CompareResult
+                    CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).Compare_indice_oggetto_finestra_confronto = Compare_indice_oggetto_finestra_confronto
                 Else
 
                 End If
@@ -110,7 +110,7 @@ Partial Module ComparisonHelpers
                 OggettiFinestra = CalibrationGlobals.Calibrations(windowIndex).num_oggetti
                 ' Object slots are 1-based, up to num_oggetti.
                 For nconf = 1 To OggettiFinestra
-                    If CalibrationGlobals.Calibrations(windowIndex).GroupArrayINTContiene(CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(nconf), GallaNor.OggettoDescrittoreClass).groupNList, windowIndex, groupIndex) Then
+                    If CalibrationGlobals.Calibrations(windowIndex).GroupArrayINTContiene(CType(CalibrationGlobals.Calibrations(windowIndex).OGGETTI_ARRAY(nconf), CalneZa.OggettoDescrittoreClass).groupNList, windowIndex, groupIndex) Then
                         ' CmdTypeClass = False lets cached per-object results be reused. The first
                         ' mismatch ends the scan.
                         If Not CompareObjectWithReference(windowIndex, False, nconf, dummyIndex) Then
@@ -179,7 +179,7 @@ Partial Module ComparisonHelpers
         ' n2 stays after the call, even when the result is False.
         If CalibrationGlobals.Calibrations(n2).num_oggetti < num_oggetti Then
             For f0 = CalibrationGlobals.Calibrations(n2).num_oggetti + 1 To num_oggetti
-                CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(f0) = New OggettoDescrittoreClassFromDatabase()
+                CalibrationGlobals.Calibrations(n2).OGGETTI_ARRAY(f0) = New OggettoDescrittoreClass()
             Next
             CalibrationGlobals.Calibrations(n2).num_oggetti = num_oggetti
         End If

@@ -1,6 +1,6 @@
-Imports GallaNor
-Imports GallaNor.MathModule
-Imports GallaNor.StringModule
+Imports CalneZa
+Imports CalneZa.MathModule
+Imports CalneZa.StringModule
 
 Namespace Calibration.Comparison
 Partial Module ComparisonHelpers
@@ -94,7 +94,7 @@ Partial Module ComparisonHelpers
 
             ' The item must be an OggettoDescrittoreClass or DirectCast throws; only 3D objects
             ' are coloured.
-            With DirectCast(AppState.CalibrationGlobals.Calibrations(i_Grafico).OGGETTI_ARRAY.Item(object_index), GallaNor.OggettoDescrittoreClass)
+            With DirectCast(AppState.CalibrationGlobals.Calibrations(i_Grafico).OGGETTI_ARRAY.Item(object_index), CalneZa.OggettoDescrittoreClass)
                 If .ThreeD_type Then
                     If (i_Compare > -1 And AppState.CalibrationGlobals.Calibrations(i_Grafico).memberCompareMode <> ComparisonModes.COMPARE_OFF) Then 'controllo cmq che ci sia una relazione di confronto oppure setto default
 
@@ -114,7 +114,7 @@ Partial Module ComparisonHelpers
                         Dim stringa_tab1 As String = "" 'stringa convertita da hex a tabellare
                         Dim stringa_tab2 As String = "" 'stringa convertita da hex a tabellare
 
-                        Dim obj_ricerca As OggettoDescrittoreClassFromDatabase = AppState.CalibrationGlobals.Calibrations(i_Grafico).OGGETTI_ARRAY.Item(object_index)
+                        Dim obj_ricerca As OggettoDescrittoreClass = AppState.CalibrationGlobals.Calibrations(i_Grafico).OGGETTI_ARRAY.Item(object_index)
 
 
                         If (AppState.CalibrationGlobals.Calibrations(i_Grafico).memberCompareMode = ComparisonModes.COMPARE_TS_BB) Then

@@ -1,5 +1,5 @@
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
 Imports AppState
 Imports AppForms
 Imports App.Calibration
@@ -65,7 +65,7 @@ Partial Module ComparisonHelpers
             CleanUneededRecordsValue, False) Then
                 If CalibrationGlobals.Calibrations(chart_to_be_noticed).BasicCalibrationInfo.CurrentDeviceIsEncrypted And ds.Tables("CalibrationValues").Columns.Contains("Open") Then XXThereIsStringValue = " AND (Open = True)"
                 IndipendeteList = New Dictionary(Of String, CalibrationValueStructureAndContent)
-                GallaNor.EvneZa.RicavaVariabiliFormule(ds, IndipendeteList, CalibrationGlobals.Calibrations(chart_to_be_noticed).nome_descrittore)
+                CalneZa.EvneZa.RicavaVariabiliFormule(ds, IndipendeteList, CalibrationGlobals.Calibrations(chart_to_be_noticed).nome_descrittore)
                 ds.Dispose()
             End If
 
@@ -94,8 +94,8 @@ Partial Module ComparisonHelpers
                     End If
                 End If
                 If XXThereIsStringValue10 Then
-                    If DirectCast(CalibrationGlobals.Calibrations(chart_to_be_noticed).OGGETTI_ARRAY(number_selected_object), GallaNor.OggettoDescrittoreClass).tipo > 0 Then
-                        Select Case DirectCast(CalibrationGlobals.Calibrations(chart_to_be_noticed).OGGETTI_ARRAY(number_selected_object), GallaNor.OggettoDescrittoreClass).tipo
+                    If DirectCast(CalibrationGlobals.Calibrations(chart_to_be_noticed).OGGETTI_ARRAY(number_selected_object), CalneZa.OggettoDescrittoreClass).tipo > 0 Then
+                        Select Case DirectCast(CalibrationGlobals.Calibrations(chart_to_be_noticed).OGGETTI_ARRAY(number_selected_object), CalneZa.OggettoDescrittoreClass).tipo
                             Case 12 To 20, 22 To 30
 
                                 ' A transfer needs three things: the lookup returns False, it
@@ -108,7 +108,7 @@ Partial Module ComparisonHelpers
 
                                             CalibrationGlobals.SetTableModified(chartSaveTo, True)
 
-                                            DirectCast(CalibrationGlobals.Calibrations(chartSaveTo).OGGETTI_ARRAY(dummy_number_selected_object), GallaNor.OggettoDescrittoreClass).GiaLetto = False
+                                            DirectCast(CalibrationGlobals.Calibrations(chartSaveTo).OGGETTI_ARRAY(dummy_number_selected_object), CalneZa.OggettoDescrittoreClass).GiaLetto = False
                                             resync_needed = True
                                         End If
                                     End If
@@ -116,7 +116,7 @@ Partial Module ComparisonHelpers
                             Case 1
                                 ' The dictionary is filled only when the source descriptor read
                                 ' succeeds.
-                                If IndipendeteList.ContainsKey(DirectCast(CalibrationGlobals.Calibrations(chart_to_be_noticed).OGGETTI_ARRAY(number_selected_object), GallaNor.OggettoDescrittoreClass).FactoryName) Then
+                                If IndipendeteList.ContainsKey(DirectCast(CalibrationGlobals.Calibrations(chart_to_be_noticed).OGGETTI_ARRAY(number_selected_object), CalneZa.OggettoDescrittoreClass).FactoryName) Then
                                     If Not CercaOggettoCorrispondente_e_Save_in_temp(chart_to_be_noticed, False, number_selected_object, dummy_number_selected_object) Then
                                         If dummy_number_selected_object > -1 Then
                                             If AreObjectsCompatible(chart_to_be_noticed, CalibrationGlobals.Calibrations(chart_to_be_noticed).finestra_confronto, number_selected_object, dummy_number_selected_object) Then
@@ -124,7 +124,7 @@ Partial Module ComparisonHelpers
 
                                                 CalibrationGlobals.SetTableModified(chartSaveTo, True)
 
-                                                DirectCast(CalibrationGlobals.Calibrations(chartSaveTo).OGGETTI_ARRAY(dummy_number_selected_object), GallaNor.OggettoDescrittoreClass).GiaLetto = False
+                                                DirectCast(CalibrationGlobals.Calibrations(chartSaveTo).OGGETTI_ARRAY(dummy_number_selected_object), CalneZa.OggettoDescrittoreClass).GiaLetto = False
                                                 resync_needed = True
                                             End If
                                         End If
@@ -162,9 +162,9 @@ Partial Module ComparisonHelpers
                     ' OGGETTI_ARRAY. Their Places lists are copied back by index afterwards, so
                     ' the reload must keep the same object count and order. Index 0 stays empty
                     ' because objects are numbered from 1.
-                    Dim oggetti_precedenti(CalibrationGlobals.Calibrations(chartSaveTo).num_oggetti) As OggettoDescrittoreClassFromDatabase
+                    Dim oggetti_precedenti(CalibrationGlobals.Calibrations(chartSaveTo).num_oggetti) As OggettoDescrittoreClass
                     For i As Integer = 1 To CalibrationGlobals.Calibrations(chartSaveTo).num_oggetti
-                        oggetti_precedenti(i) = CType(CalibrationGlobals.Calibrations(chartSaveTo).OGGETTI_ARRAY(i).Clone(), OggettoDescrittoreClassFromDatabase)
+                        oggetti_precedenti(i) = CType(CalibrationGlobals.Calibrations(chartSaveTo).OGGETTI_ARRAY(i).Clone(), OggettoDescrittoreClass)
                     Next i
                     CalibrationGlobals.Calibrations(chartSaveTo).Leggi_descrittore_dtb(AppState2.CalibrationEditorModule.IsOnline, ApplicationModule.IsDirty, AppRoot.MainForms.MainWindow, CalibrationGlobals.CalibrationMenus(chartSaveTo).tutti.Text, ds, CalibrationGlobals.Calibrations(chartSaveTo).nome_descrittore, chartSaveTo, True)
                     For i As Integer = 1 To CalibrationGlobals.Calibrations(chartSaveTo).num_oggetti
@@ -195,8 +195,8 @@ Partial Module ComparisonHelpers
                     End If
                 End If
                 If XXThereIsStringValue11 Then
-                    If DirectCast(CalibrationGlobals.Calibrations(chart_to_be_noticed).OGGETTI_ARRAY(number_selected_object), GallaNor.OggettoDescrittoreClass).tipo > 0 Then
-                        Select Case DirectCast(CalibrationGlobals.Calibrations(chart_to_be_noticed).OGGETTI_ARRAY(number_selected_object), GallaNor.OggettoDescrittoreClass).tipo
+                    If DirectCast(CalibrationGlobals.Calibrations(chart_to_be_noticed).OGGETTI_ARRAY(number_selected_object), CalneZa.OggettoDescrittoreClass).tipo > 0 Then
+                        Select Case DirectCast(CalibrationGlobals.Calibrations(chart_to_be_noticed).OGGETTI_ARRAY(number_selected_object), CalneZa.OggettoDescrittoreClass).tipo
                             Case 12 To 20, 22 To 30
                             Case Else
                                 If Not CercaOggettoCorrispondente_e_Save_in_temp(chart_to_be_noticed, False, number_selected_object, dummy_number_selected_object) Then
@@ -206,7 +206,7 @@ Partial Module ComparisonHelpers
 
                                             CalibrationGlobals.SetTableModified(chartSaveTo, True)
 
-                                            DirectCast(CalibrationGlobals.Calibrations(chartSaveTo).OGGETTI_ARRAY(dummy_number_selected_object), GallaNor.OggettoDescrittoreClass).GiaLetto = False
+                                            DirectCast(CalibrationGlobals.Calibrations(chartSaveTo).OGGETTI_ARRAY(dummy_number_selected_object), CalneZa.OggettoDescrittoreClass).GiaLetto = False
                                         End If
                                     End If
                                 End If
@@ -217,7 +217,7 @@ Partial Module ComparisonHelpers
             Next number_selected_object
             CalibrationGridHelper.UpdateStatusMessage(chartSaveTo, "")
             AppRoot.MainForms.MainWindow.Progresso.Visible = False
-            Dim ricerca_campo_oggetto As New OggettoDescrittoreClassFromDatabase
+            Dim ricerca_campo_oggetto As New OggettoDescrittoreClass
             ' Checksums are loaded and shown after both passes, so they cover every transferred
             ' byte.
             CalibrationGridHelper.LoadAndVerifyChecksum(chartSaveTo, ricerca_campo_oggetto, N_BitSDAddress, N_BitinByte, False)
@@ -271,7 +271,7 @@ Partial Module ComparisonHelpers
     ''' variable and signedness all match. And does not short-circuit, so every field is compared
     ''' and both objects must cast to OggettoDescrittoreClass.
     ''' </summary>
-    Function AreObjectDescriptorsEqual(ByVal o1 As OggettoDescrittoreClassFromDatabase, ByVal o2 As OggettoDescrittoreClassFromDatabase) As Boolean
+    Function AreObjectDescriptorsEqual(ByVal o1 As OggettoDescrittoreClass, ByVal o2 As OggettoDescrittoreClass) As Boolean
         Return CStr(CType(o1, OggettoDescrittoreClass).FactoryName) = CStr(CType(o2, OggettoDescrittoreClass).FactoryName) And _
                 CType(o1, OggettoDescrittoreClass).tipo = CType(o2, OggettoDescrittoreClass).tipo And _
                 CType(o1, OggettoDescrittoreClass).tipondim = CType(o2, OggettoDescrittoreClass).tipondim And _
@@ -290,7 +290,7 @@ Partial Module ComparisonHelpers
     ''' device tables, only the changed span is written, and each written byte is logged with its
     ''' previous value.
     ''' </summary>
-    Function CercaOggettoCorrispondente_e_Transfer(ByVal chartSourceAssignedIndexValue As Integer, ByVal chartDestinationAssignedIndexValue As Integer, ByVal o_Source As OggettoDescrittoreClassFromDatabase, ByVal o_Dest As OggettoDescrittoreClassFromDatabase, ByVal number_selected_object_source As Integer, ByVal number_selected_object_dest As Integer, ByRef FileCopyStepChangedBufferValue() As GallaNor.EvneZa.ModifiedByteInfo, ByRef FileCopyPositionInBufferInSDValue As Integer) As Boolean
+    Function CercaOggettoCorrispondente_e_Transfer(ByVal chartSourceAssignedIndexValue As Integer, ByVal chartDestinationAssignedIndexValue As Integer, ByVal o_Source As OggettoDescrittoreClass, ByVal o_Dest As OggettoDescrittoreClass, ByVal number_selected_object_source As Integer, ByVal number_selected_object_dest As Integer, ByRef FileCopyStepChangedBufferValue() As CalneZa.EvneZa.ModifiedByteInfo, ByRef FileCopyPositionInBufferInSDValue As Integer) As Boolean
 
 
         ' Both arrays have QByte + 1 elements and are used from index 1, leaving index 0 unused.

@@ -7,7 +7,7 @@ Imports MainMenuUi
 Namespace Calibration.Comparison
 Partial Friend Module ComparisonHelpers
 
-  Public Function CopyObjectBytes(ByVal device_index_from As Integer, ByVal device_index_to As Integer, ByVal objdesc_from As GallaNor.OggettoDescrittoreClassFromDatabase, ByVal objdesc_to As GallaNor.OggettoDescrittoreClassFromDatabase, ByVal grupppo_index_from As Integer, ByVal grupppo_index_to As Integer, ByRef SourceArrayFonte As Byte(), ByRef SourceArrayDestinazione As Byte(), ByVal base_address_write_dest As Integer) As Boolean
+  Public Function CopyObjectBytes(ByVal device_index_from As Integer, ByVal device_index_to As Integer, ByVal objdesc_from As CalneZa.OggettoDescrittoreClass, ByVal objdesc_to As CalneZa.OggettoDescrittoreClass, ByVal grupppo_index_from As Integer, ByVal grupppo_index_to As Integer, ByRef SourceArrayFonte As Byte(), ByRef SourceArrayDestinazione As Byte(), ByVal base_address_write_dest As Integer) As Boolean
     Dim i As Integer
     Dim minadressFonte_X, maxadressFonte_X, minadressFonte_Z, maxadressFonte_Z, minadressFonte_Y, maxadressFonte_Y, minadressFonteinversa As Integer, maxadressFonteinversa As Integer
     Dim ii, lung_byte_obj As Integer
@@ -98,7 +98,7 @@ Partial Friend Module ComparisonHelpers
         Dim value_formato_stringa_to As String = ""
 
 
-        Dim O_temp As GallaNor.OggettoDescrittoreClassFromDatabase = CalibrationGlobals.Calibrations(device_index_from).OGGETTI_ARRAY(grupppo_index_from)
+        Dim O_temp As CalneZa.OggettoDescrittoreClass = CalibrationGlobals.Calibrations(device_index_from).OGGETTI_ARRAY(grupppo_index_from)
         value_formato_stringa_from = O_temp.riga(riga_index).Format
         ' If LeggiArray fails, my_value keeps the value from the previous element, or 0 on the
         ' first one.
@@ -107,14 +107,14 @@ Partial Friend Module ComparisonHelpers
             source_value_X = ARRAYstring(0)
             my_value = O_temp.riga(riga_index).Scaling.bintoing_edit_bit(source_value_X, O_temp.lunghezza_in_bytes.QBit, O_temp.Signed)
           Else
-            source_value_X = GallaNor.MathModule.CalcolavaloreDaArray(ARRAYstring)
+            source_value_X = CalneZa.MathModule.CalcolavaloreDaArray(ARRAYstring)
             my_value = O_temp.riga(riga_index).Scaling.Bintoing_X(source_value_X, O_temp.BytesSingolaVar, O_temp.Signed)
           End If
         End If
 
         O_temp = Nothing
 
-        Dim O As GallaNor.OggettoDescrittoreClassFromDatabase = CalibrationGlobals.Calibrations(device_index_to).OGGETTI_ARRAY(grupppo_index_to)
+        Dim O As CalneZa.OggettoDescrittoreClass = CalibrationGlobals.Calibrations(device_index_to).OGGETTI_ARRAY(grupppo_index_to)
 
         value_formato_stringa_to = O.riga(riga_index).Format
 
@@ -140,10 +140,10 @@ Partial Friend Module ComparisonHelpers
                 ' In LSB-first order, field bit ii_of_bit maps straight to that bit of the low
                 ' byte, or to bit ii_of_bit - 8 of the high byte. For a field starting at bit 6
                 ' with 3 bits, value bits 0..2 go to low-byte bits 6 and 7, then high-byte bit 0.
-                LeastTemp = GallaNor.MathModule.valore_dei_bit(valore_destination, ii_of_bit - O.byte_inizio.QBit, ii_of_bit - O.byte_inizio.QBit, False)
+                LeastTemp = CalneZa.MathModule.valore_dei_bit(valore_destination, ii_of_bit - O.byte_inizio.QBit, ii_of_bit - O.byte_inizio.QBit, False)
                 Call CalibrationUtilities.SetBitByFlag(lowbyte, LeastTemp, ii_of_bit)
               Else
-                LeastTemp = GallaNor.MathModule.valore_dei_bit(valore_destination, ii_of_bit - O.byte_inizio.QBit, ii_of_bit - O.byte_inizio.QBit, False)
+                LeastTemp = CalneZa.MathModule.valore_dei_bit(valore_destination, ii_of_bit - O.byte_inizio.QBit, ii_of_bit - O.byte_inizio.QBit, False)
                 MostTemp = ii_of_bit - 8
                 Call CalibrationUtilities.SetBitByFlag(highbyte, LeastTemp, MostTemp)
               End If
@@ -155,7 +155,7 @@ Partial Friend Module ComparisonHelpers
             Dim final_byte As Byte = O.byte_inizio.QBit + O.lunghezza_in_bytes.QBit - 1
             For ii_of_bit As Byte = initial_byte To final_byte
               If ii_of_bit < 8 Then
-                MostTemp = GallaNor.MathModule.valore_dei_bit(valore_destination, ii_of_bit - O.byte_inizio.QBit, ii_of_bit - O.byte_inizio.QBit, False)
+                MostTemp = CalneZa.MathModule.valore_dei_bit(valore_destination, ii_of_bit - O.byte_inizio.QBit, ii_of_bit - O.byte_inizio.QBit, False)
 
                 ' When the device is not LSB-first, bit positions inside each byte are mirrored.
                 ' For a field starting at bit 6 with 3 bits, value bits 0 and 1 land on low-byte
@@ -163,7 +163,7 @@ Partial Friend Module ComparisonHelpers
                 LeastTemp = (7 - ii_of_bit)
                 Call CalibrationUtilities.SetBitByFlag(lowbyte, MostTemp, LeastTemp)
               Else
-                LeastTemp = GallaNor.MathModule.valore_dei_bit(valore_destination, ii_of_bit - O.byte_inizio.QBit, ii_of_bit - O.byte_inizio.QBit, False)
+                LeastTemp = CalneZa.MathModule.valore_dei_bit(valore_destination, ii_of_bit - O.byte_inizio.QBit, ii_of_bit - O.byte_inizio.QBit, False)
                 MostTemp = (7 - (ii_of_bit - 8))
                 Call CalibrationUtilities.SetBitByFlag(highbyte, LeastTemp, MostTemp)
               End If

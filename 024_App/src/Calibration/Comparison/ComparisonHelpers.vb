@@ -1,10 +1,10 @@
-Imports GallaNor.ECTConst
+Imports CalneZa.ECTConst
 Imports GallaNor.Calibrazione
 Imports GallaNor.Calibrazione.CalibrazioneClass
 Imports TalvaLor
 Imports DorroLio
 Imports DevComponents.AdvTree
-Imports GallaNor
+Imports CalneZa
 Imports Nevron.System
 Imports Nevron.Chart
 Imports App.Calibration

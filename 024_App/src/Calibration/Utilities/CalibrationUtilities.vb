@@ -2,12 +2,12 @@ Option Strict Off
 Option Explicit On
 
 Imports System.IO
-Imports GallaNor.EvneZa
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.FileModule
-Imports GallaNor.ECTConst
-Imports GallaNor.MathModule
-Imports GallaNor.RegistryUtilityModule
+Imports CalneZa.EvneZa
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.FileModule
+Imports CalneZa.ECTConst
+Imports CalneZa.MathModule
+Imports CalneZa.RegistryUtilityModule
 
 Namespace Calibration.Utilities
 Module CalibrationUtilities

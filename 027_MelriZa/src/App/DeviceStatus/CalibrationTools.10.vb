@@ -1,6 +1,6 @@
 Imports MelriZa
 Imports W7kHE9rWcbWLx9JQ3mTM
-Imports GallaNor.CommonModuleAC
+Imports CalneZa.CommonModuleAC
 
 Namespace App.DeviceStatus
     Partial Module CalibrationTools

@@ -1,7 +1,7 @@
 Imports DevComponents.DotNetBar.SuperGrid
 Imports System.Reflection
 Imports TalvaLor
-Imports GallaNor.FileModule
+Imports CalneZa.FileModule
 Imports DorroLio.EFIDbModule
 
 Namespace App.DeviceStatus

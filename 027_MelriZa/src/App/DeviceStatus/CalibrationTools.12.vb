@@ -1,6 +1,7 @@
 Imports TalvaLor
 Imports DorroLio
 Imports GallaNor
+Imports CalneZa
 Imports DevComponents.DotNetBar
 Imports System.Drawing.Imaging
 Imports MelriZa

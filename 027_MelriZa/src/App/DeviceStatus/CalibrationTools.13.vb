@@ -111,7 +111,7 @@ Partial Friend Module CalibrationTools
             ' The raw argument text is kept even when it holds no v(...) key, and the other three
             ' arrays get "" for it. All four arrays stay index-aligned at i - 1.
             vrettificatovet(i - 1) = Keyinvettaddr
-            GallaNor.StringModule.EstrapolaStringaFraDelimitatori(1, Keyinvettaddr, "v(", ")", substring, start, endd, True)
+            CalneZa.StringModule.EstrapolaStringaFraDelimitatori(1, Keyinvettaddr, "v(", ")", substring, start, endd, True)
             If substring <> "" Then 'trovata una chiave
                 'implemento solo triple key ufo (o select su nome canale) -> verranno poi considerate in base al tipo di out get/set troncatura del campo
 
@@ -131,7 +131,7 @@ Partial Friend Module CalibrationTools
             End If
 
         Next
-        Dim objstringbuilder As New GallaNor.Stringclass
+        Dim objstringbuilder As New CalneZa.Stringclass
         Return objstringbuilder.sprintf(vettore(0), vrettificatovet, versostringavar, tiposostituende, formatostring)
 
     End Function
@@ -206,7 +206,7 @@ Partial Friend Module CalibrationTools
                     End If
                 End If
                 q_selected_rows_brdcom = sQrowDR.Select(select_qstr)
-                GallaNor.CommonModuleAC.RiduciRigheInBaseACase2(q_selected_rows_brdcom, "FactoryName", sQTABADR, AppContext.AppContext.SeleDevDictionary(0).ECTCommObj.DevIDVAR(sQDbPure).ElfOriented)
+                CalneZa.CommonModuleAC.RiduciRigheInBaseACase2(q_selected_rows_brdcom, "FactoryName", sQTABADR, AppContext.AppContext.SeleDevDictionary(0).ECTCommObj.DevIDVAR(sQDbPure).ElfOriented)
             Else
                 'pusho letteralmente la tabella in caso di array
                 is_the_original_string_switching_to_float = True
@@ -232,7 +232,7 @@ Partial Friend Module CalibrationTools
                 ' formats as hex in device byte order.
                 Dim selected_type As Integer = CInt(Val(q_selected_rows_brdcom(0)("Type"))) And 255
                 scaledtype = CInt(Val(q_selected_rows_brdcom(0)("Type")) / 256) And 255
-                GallaNor.EvneZa.GetScalingParameters(q_selected_rows_brdcom(0), sQrowDR.DataSet.Tables("CalibrationScalings"), "Channel_ScalingID", ScaleConv)
+                CalneZa.EvneZa.GetScalingParameters(q_selected_rows_brdcom(0), sQrowDR.DataSet.Tables("CalibrationScalings"), "Channel_ScalingID", ScaleConv)
                 output_format = CStr(q_selected_rows_brdcom(0)("Format"))
 
                 'devo prendere il tipo
@@ -249,45 +249,45 @@ Partial Friend Module CalibrationTools
 
         If is_the_original_string_switching_to_float = True Then
             Dim hexstring As String
-            hexstring = GallaNor.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), False, tmparray)
+            hexstring = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), False, tmparray)
             ' btipo is always decoded from the hex in buffer order, whatever the case below picks
             ' for the other two outputs.
-            btipo = GallaNor.StringModule.STRING_FROM_HEX(hexstring, CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible))
+            btipo = CalneZa.StringModule.STRING_FROM_HEX(hexstring, CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible))
 
             ' The cases compare scaledtype multiplied back by 256, so 1280, 512, 768 and 1024
             ' stand for scaledtype 5, 2, 3 and 4. Only case 5 and Case Else apply the device
             ' LSBMSB order. Cases 2, 3 and 4 keep the buffer order.
             Select Case scaledtype * 256
                 Case 1280
-                    sQaddress = GallaNor.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), AppContext.AppContext.SeleDevDictionary(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, tmparray)
+                    sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), AppContext.AppContext.SeleDevDictionary(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, tmparray)
                     sQaddress = "0x" & sQaddress
                     brettificato = sQaddress
                 Case 512
-                    sQaddress = GallaNor.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), False, tmparray)
+                    sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), False, tmparray)
                     sQaddress = "0x" & sQaddress
                     brettificato = sQaddress
                 Case 768
-                    sQaddress = GallaNor.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), False, tmparray)
+                    sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), False, tmparray)
                     sQaddress = "0x" & sQaddress
-                    brettificato = GallaNor.StringModule.BIN_FROM_HEX(sQaddress)
+                    brettificato = CalneZa.StringModule.BIN_FROM_HEX(sQaddress)
                 Case 1024
-                    sQaddress = GallaNor.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), False, tmparray)
-                    brettificato = GallaNor.StringModule.STRING_FROM_HEX(sQaddress, CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible))
+                    sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), False, tmparray)
+                    brettificato = CalneZa.StringModule.STRING_FROM_HEX(sQaddress, CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible))
                     sQaddress = "0x" & sQaddress
                 Case Else
 
                     ' ELFVarType 3 reads the buffer as a floating value and scales it with
                     ' ScaleConv. Every other ELFVarType goes through the integer path below.
                     If adow = 3 Then
-                        sQaddress = GallaNor.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), AppContext.AppContext.SeleDevDictionary(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, tmparray)
+                        sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), AppContext.AppContext.SeleDevDictionary(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, tmparray)
                         Dim vtemp As Double
                         Dim RealZ As Boolean
-                        vtemp = GallaNor.MathModule.GeneralReadFloatDataFromBuffer(tmparray, CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), AppContext.AppContext.SeleDevDictionary(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, RealZ)
+                        vtemp = CalneZa.MathModule.GeneralReadFloatDataFromBuffer(tmparray, CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), AppContext.AppContext.SeleDevDictionary(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, RealZ)
                         vtemp = ScaleConv.IngOrigToScaledIng_X_Double(vtemp)
-                        brettificato = GallaNor.StringModule.NUM_to_STRINGA_formato(vtemp, output_format)
+                        brettificato = CalneZa.StringModule.NUM_to_STRINGA_formato(vtemp, output_format)
                         sQaddress = "0x" & sQaddress
                     Else
-                        sQaddress = GallaNor.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), AppContext.AppContext.SeleDevDictionary(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, tmparray)
+                        sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), AppContext.AppContext.SeleDevDictionary(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, tmparray)
                         Dim vtemp2 As Double
                         Dim varulongdown As ULong
                         Try
@@ -295,13 +295,13 @@ Partial Friend Module CalibrationTools
                             ' throws here, and the value falls back to 0 before scaling.
                             varulongdown = CULng("&h" & sQaddress)
                         Catch ex As Exception
-                            GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                            CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                             varulongdown = 0
                         End Try
 
                         ' The last argument is True only for scaledtype 1.
                         vtemp2 = ScaleConv.Bintoing_X(varulongdown, CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), (scaledtype = 1))
-                        brettificato = GallaNor.StringModule.NUM_to_STRINGA_formato(vtemp2, output_format)
+                        brettificato = CalneZa.StringModule.NUM_to_STRINGA_formato(vtemp2, output_format)
                         sQaddress = "0x" & sQaddress
                     End If
             End Select
@@ -392,7 +392,7 @@ Partial Friend Module CalibrationTools
 
         Dim inrescache As Boolean
         Dim TipologiaCalibrazione As Controllo_tipo_potenziometro = MainImageDict.ItemControllers(CtrlWinTmp.windowindex).GetPotentiometerControl(CtrlWinTmp.MyKeyInCollection, inrescache)
-        Dim PassedPassaggioDatiEditazioneCalibrazione As GallaNor.EvneZa.PassaggioDatiEditazioneCalibrazione
+        Dim PassedPassaggioDatiEditazioneCalibrazione As CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione
         PassedPassaggioDatiEditazioneCalibrazione = Nothing
 
         Dim completedbname As String

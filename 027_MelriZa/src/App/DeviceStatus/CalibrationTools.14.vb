@@ -1,6 +1,7 @@
 Imports System.IO
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
+Imports EvneZa = CalneZa.EvneZa
 Imports DorroLio
 Imports W7kHE9rWcbWLx9JQ3mTM
 

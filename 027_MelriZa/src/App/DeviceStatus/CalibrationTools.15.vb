@@ -1,7 +1,7 @@
 Imports DorroLio
 Imports RemoteDeviceManagementInterface
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
 Imports ECTSCLibrary
 Imports DevComponents.DotNetBar
 
@@ -152,7 +152,7 @@ Partial Module CalibrationTools
 
             If encrypted = True Then
                 sStr = IO.File.ReadAllText(fileName)
-                Dim keyBytes As Byte() = GallaNor.BriraLix.cooler()
+                Dim keyBytes As Byte() = CalneZa.BriraLix.cooler()
                 ' Only the first 100 bytes of the key array are used, after they pass through
                 ' PULISCI_STRINGA.
                 sStr = StringCipher.DecryptUTF8(sStr, PULISCI_STRINGA(System.Text.Encoding.ASCII.GetString(keyBytes, 0, 100), False))

@@ -1,4 +1,6 @@
 Imports GallaNor
+Imports CalneZa
+Imports EvneZa = CalneZa.EvneZa
 Imports DorroLio
 Imports System.Drawing.Printing
 Imports TalvaLor

@@ -2,10 +2,10 @@ Option Explicit On
 Imports DorroLio
 Imports DorroLio.EFITBaseNET
 Imports TalvaLor
-Imports GallaNor.StringModule
-Imports GallaNor.ECTConst
-Imports GallaNor
-Imports GallaNor.EvneZa
+Imports CalneZa.StringModule
+Imports CalneZa.ECTConst
+Imports CalneZa
+Imports CalneZa.EvneZa
 Imports System.IO
 Imports MelriZa
 Imports W7kHE9rWcbWLx9JQ3mTM

@@ -3,7 +3,7 @@ Imports CalibrationData
 Imports CalibrationMessaging
 Imports TalvaLor
 Imports MelriZa
-Imports GallaNor
+Imports CalneZa
 Imports MainWindow
 Imports VEAXKUri1SumupvQThgK
 Imports W7kHE9rWcbWLx9JQ3mTM

@@ -1,6 +1,6 @@
 Imports System.Collections.Generic
 Imports TalvaLor
-Imports GallaNor
+Imports CalneZa
 Imports DorroLio
 Imports System.IO
 Imports RemoteDeviceManagementInterface
@@ -180,13 +180,13 @@ Namespace App.DeviceStatus
                             If Ctrl.CtrlAggiornabile Then
                                 Select Case Ctrl.tipo
                                     Case UC_type._2INOUTIO, UC_type._2INOUTV0_V10, UC_type._3INOUTV0_V10, UC_type._4INOUT_PH_EC, UC_type._2INOUTI420, UC_type._4INOUTPH_V2, UC_type._BLTROB, UC_type._OPTRH, UC_type._OPTRHTLISC, UC_type._ROBTOUCH_CO2
-                                        If Ctrl.SamplingType = GallaNor.ECTConst.SamplingTypes.AllEvents Then
+                                        If Ctrl.SamplingType = CalneZa.ECTConst.SamplingTypes.AllEvents Then
                                             ' AllEvents adds no number, only the " oo" marker at
                                             ' the end. If every control uses AllEvents, the list
                                             ' stays empty and the text is blank.
                                             AddExceptionalSampling = True
 
-                                        ElseIf Ctrl.SamplingType = GallaNor.ECTConst.SamplingTypes.AllChanges Then
+                                        ElseIf Ctrl.SamplingType = CalneZa.ECTConst.SamplingTypes.AllChanges Then
                                             ' AllChanges is recorded as rate 0. After sorting, it
                                             ' always comes first.
                                             Dim Sampl As Double = 0

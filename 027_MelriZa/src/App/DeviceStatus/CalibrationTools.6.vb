@@ -1,6 +1,6 @@
 Imports System.IO
 
-Imports GallaNor
+Imports CalneZa
 Imports W7kHE9rWcbWLx9JQ3mTM
 Imports DialogService
 Imports CalibrationData

@@ -1,6 +1,6 @@
-Imports GallaNor.EvneZa
-Imports GallaNor.BriraLix
-Imports GallaNor.StringModule
+Imports CalneZa.EvneZa
+Imports CalneZa.BriraLix
+Imports CalneZa.StringModule
 Imports DorroLio
 Imports W7kHE9rWcbWLx9JQ3mTM
 

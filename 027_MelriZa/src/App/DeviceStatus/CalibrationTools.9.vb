@@ -1,6 +1,6 @@
-Imports GallaNor
-Imports GallaNor.MathModule
-Imports GallaNor.FormAndControlModule
+Imports CalneZa
+Imports CalneZa.MathModule
+Imports CalneZa.FormAndControlModule
 Imports TalvaLor
 
 Namespace App.DeviceStatus

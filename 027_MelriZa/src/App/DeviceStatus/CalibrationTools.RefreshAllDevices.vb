@@ -1,6 +1,8 @@
 Imports GallaNor
-Imports GallaNor.ECTConst
-Imports GallaNor.EvneZa
+Imports CalneZa
+Imports EvneZa = CalneZa.EvneZa
+Imports CalneZa.ECTConst
+Imports CalneZa.EvneZa
 Imports TalvaLor
 Imports MelriZa
 Imports W7kHE9rWcbWLx9JQ3mTM

@@ -20,26 +20,26 @@ Imports System.Xml.XPath
 Imports System.Xml.Serialization
 Imports DorroLio.EFIDbModule
 Imports TalvaLor.ECTBaseModule
-Imports GallaNor.StringModule
-Imports GallaNor.TimeModule
+Imports CalneZa.StringModule
+Imports CalneZa.TimeModule
 Imports GallaNor.SerializzazioneModule
 Imports GallaNor.CNumModule
 Imports DorroLio.ECTDbGlobalModule
-Imports GallaNor.FileModule
+Imports CalneZa.FileModule
 Imports GallaNor.BoxPrecompilazioneModule
 Imports TalvaLor.CtrlWinClass
 Imports DevComponents.DotNetBar.SuperGrid
 Imports TalvaLor.ObjectElement
 Imports GallaNor.ObjectElementModule
 Imports DorroLio.ECTDbCalibrationModule
-Imports GallaNor.EvneZa
+Imports CalneZa.EvneZa
 Imports DevComponents.DotNetBar.Controls
-Imports GallaNor.ECTConst
+Imports CalneZa.ECTConst
 Imports DorroLio
 Imports RemoteDeviceManagementStartStop
-Imports GallaNor
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.BriraLix
+Imports CalneZa
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.BriraLix
 Imports W7kHE9rWcbWLx9JQ3mTM
 
 #End Region
@@ -495,7 +495,7 @@ Partial Module CalibrationTools
 
                 Do While EFIDB.EFIDtbTableRecordsEof = False
 
-                    Select Case CType(listaoggettiTipoEa, GallaNor.ECTConst.ObjectElementTipoElementoApplicativo)
+                    Select Case CType(listaoggettiTipoEa, CalneZa.ECTConst.ObjectElementTipoElementoApplicativo)
                         Case ECTConst.ObjectElementTipoElementoApplicativo.eTEA_520_Calibrazioni, ECTConst.ObjectElementTipoElementoApplicativo.eTEA_530_Curve_Calibrate, ECTConst.ObjectElementTipoElementoApplicativo.eTEA_540_Mappe_Calibrate
 
                             auto = auto + 1
@@ -538,7 +538,7 @@ Partial Module CalibrationTools
                             ' engineering-only sampling and the grid on. Only interval and
                             ' sampling type are written back to the row; the grid default is not.
                             If Not minimumsamplingtimeok Then
-                                Select Case CType(listaoggettiTipoEa, GallaNor.ECTConst.ObjectElementTipoElementoApplicativo)
+                                Select Case CType(listaoggettiTipoEa, CalneZa.ECTConst.ObjectElementTipoElementoApplicativo)
                                     Case ECTConst.ObjectElementTipoElementoApplicativo.eTEA_520_Calibrazioni
                                         'Nel caso in cui il campo non esista, attiva comunque la casella di spunta
                                         tmpCtrlWinClass.MinimumSamplingIntervalInSeconds = 0.0
@@ -557,7 +557,7 @@ Partial Module CalibrationTools
                             End If
 
                             If Not samplingtypeok Then
-                                Select Case CType(listaoggettiTipoEa, GallaNor.ECTConst.ObjectElementTipoElementoApplicativo)
+                                Select Case CType(listaoggettiTipoEa, CalneZa.ECTConst.ObjectElementTipoElementoApplicativo)
                                     Case ECTConst.ObjectElementTipoElementoApplicativo.eTEA_520_Calibrazioni
                                         tmpCtrlWinClass.SamplingType = ECTConst.SamplingTypes.eST_UserDefined
                                     Case ECTConst.ObjectElementTipoElementoApplicativo.eTEA_530_Curve_Calibrate, ECTConst.ObjectElementTipoElementoApplicativo.eTEA_540_Mappe_Calibrate
@@ -571,7 +571,7 @@ Partial Module CalibrationTools
                             End If
 
                             If Not gridvisibleok Then
-                                Select Case CType(listaoggettiTipoEa, GallaNor.ECTConst.ObjectElementTipoElementoApplicativo)
+                                Select Case CType(listaoggettiTipoEa, CalneZa.ECTConst.ObjectElementTipoElementoApplicativo)
                                     Case ECTConst.ObjectElementTipoElementoApplicativo.eTEA_520_Calibrazioni
                                         'Nel caso in cui il campo non esista, disabilita la griglia per i valori
                                         tmpCtrlWinClass.GridIsVisible = False
@@ -597,7 +597,7 @@ Partial Module CalibrationTools
                             If Optional_ThreeDElevation Then
                                 tmpCtrlWinClass.ThreeDChartElevation = Val(EFIDB.EFIDtbTableRecordSet("ThreeDChartElevation"))
                             Else
-                                Select Case CType(listaoggettiTipoEa, GallaNor.ECTConst.ObjectElementTipoElementoApplicativo)
+                                Select Case CType(listaoggettiTipoEa, CalneZa.ECTConst.ObjectElementTipoElementoApplicativo)
                                     Case ECTConst.ObjectElementTipoElementoApplicativo.eTEA_540_Mappe_Calibrate
                                         'Defaults to 38 degrees elevation
                                         tmpCtrlWinClass.ThreeDChartElevation = 38.0
@@ -614,7 +614,7 @@ Partial Module CalibrationTools
                                 tmpCtrlWinClass.ThreeDChartRotation = Val(EFIDB.EFIDtbTableRecordSet("ThreeDChartRotation"))
                             Else
 
-                                Select Case CType(listaoggettiTipoEa, GallaNor.ECTConst.ObjectElementTipoElementoApplicativo)
+                                Select Case CType(listaoggettiTipoEa, CalneZa.ECTConst.ObjectElementTipoElementoApplicativo)
                                     Case ECTConst.ObjectElementTipoElementoApplicativo.eTEA_540_Mappe_Calibrate
                                         'Defaults to -28 degrees rotation
                                         tmpCtrlWinClass.ThreeDChartRotation = -28.0

@@ -1,10 +1,10 @@
 Imports W7kHE9rWcbWLx9JQ3mTM
 
-Imports GallaNor.ECTConst
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.StringModule
-Imports GallaNor.FontModule
-Imports GallaNor.BriraLix
+Imports CalneZa.ECTConst
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.StringModule
+Imports CalneZa.FontModule
+Imports CalneZa.BriraLix
 
 Imports MelriZa
 

@@ -1,10 +1,10 @@
 Option Explicit On
 
-Imports GallaNor
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.MathModule
-Imports GallaNor.EvneZa
-Imports GallaNor.StringModule
+Imports CalneZa
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.MathModule
+Imports CalneZa.EvneZa
+Imports CalneZa.StringModule
 Imports TalvaLor
 Imports TalvaLor.CommToECUBaseClass
 Imports TalvaLor.ECUSharedResources
@@ -57,7 +57,7 @@ Module KnobController
 
             _receivedFrame = data
             _replyReceived = True
-            GallaNor.CommonModuleAC.SuperDebugPrint(My.Computer.Clock.TickCount & " ricevuta riposta via tcp")
+            CalneZa.CommonModuleAC.SuperDebugPrint(My.Computer.Clock.TickCount & " ricevuta riposta via tcp")
         End If
 
     End Sub
@@ -323,7 +323,7 @@ ErrorHandler:
 
         Dim FF As Double = dummyRAMValue
         Dim MM As Double = 0
-        If GallaNor.EvneZa.IsSigned(ctrldatacode.CustomConversionANDType) Then
+        If CalneZa.EvneZa.IsSigned(ctrldatacode.CustomConversionANDType) Then
             ' Sign extension by byte size. Example, size 2: MM = 65536, so 65535 becomes -1 and
             ' 40000 becomes -25536. Because of IntPower, a size of 0 gives MM = 256.
             MM = IntPower(256S, CShort(ctrldatacode.VarAddressAndSize.VarSource.CustomSize(IsGridVisible)))
@@ -426,14 +426,14 @@ ErrorHandler:
         ' A signed knob's conversion type is overwritten with 256, and this change persists on the
         ' control passed in. Structural range example, 2 bytes: unsigned 0 to 65535, signed -32768
         ' to 32767.
-        If GallaNor.EvneZa.IsSigned(e.CustomConversionANDType) Then
+        If CalneZa.EvneZa.IsSigned(e.CustomConversionANDType) Then
             e.CustomConversionANDType = 256
             MasterminimoCustomEAssoluto = -IntPower(256S, CShort(NumByteLeggiPot)) / 2
 
         End If
 
         Dim MasterMassimoCustomEAssoluto As Double = IntPower(256S, NumByteLeggiPot) - 1
-        If GallaNor.EvneZa.IsSigned(e.CustomConversionANDType) Then
+        If CalneZa.EvneZa.IsSigned(e.CustomConversionANDType) Then
             e.CustomConversionANDType = 256
             MasterMassimoCustomEAssoluto = ((IntPower(256S, NumByteLeggiPot) / 2)) - 1
 
@@ -442,21 +442,21 @@ ErrorHandler:
         e.PotMinStrutturale_ING_scaled = MasterminimoCustomEAssoluto
         e.PotMaxStrutturale_ING_scaled = MasterMassimoCustomEAssoluto
 
-        Dim slaveminimo_ing As Double = GallaNor.EvneZa.ForcePositive(e.PotMinStrutturale_ING_scaled, NumByteLeggiPot, GallaNor.EvneZa.IsSigned(e.CustomConversionANDType))
-        Dim slavemassimo_ing As Double = GallaNor.EvneZa.ForcePositive(e.PotMaxStrutturale_ING_scaled, NumByteLeggiPot, GallaNor.EvneZa.IsSigned(e.CustomConversionANDType))
+        Dim slaveminimo_ing As Double = CalneZa.EvneZa.ForcePositive(e.PotMinStrutturale_ING_scaled, NumByteLeggiPot, CalneZa.EvneZa.IsSigned(e.CustomConversionANDType))
+        Dim slavemassimo_ing As Double = CalneZa.EvneZa.ForcePositive(e.PotMaxStrutturale_ING_scaled, NumByteLeggiPot, CalneZa.EvneZa.IsSigned(e.CustomConversionANDType))
 
         '''''''''''''''''''''' primo giro massimi e minimi assoluti
 
         '/////trasformazione dei numeri binari in numeri interpretabili in Ingegneria
-        Dim xxxstringa1 As Double = (e.CustomScaling.Bintoing_X(slaveminimo_ing, NumByteLeggiPot, GallaNor.EvneZa.IsSigned(e.CustomConversionANDType)))
-        Dim xxxstringa3 As Double = (e.CustomScaling.Bintoing_X(slavemassimo_ing, NumByteLeggiPot, GallaNor.EvneZa.IsSigned(e.CustomConversionANDType)))
-        Dim xxxstringa_limi As Double = (e.CustomScaling.Bintoing_X(e.PotLimMinCustom_NOT_scaled, NumByteLeggiPot, GallaNor.EvneZa.IsSigned(e.CustomConversionANDType)))
-        Dim xxxstringa_limamx As Double = (e.CustomScaling.Bintoing_X(e.PotLimMaxCustom_NOT_scaled, NumByteLeggiPot, GallaNor.EvneZa.IsSigned(e.CustomConversionANDType)))
+        Dim xxxstringa1 As Double = (e.CustomScaling.Bintoing_X(slaveminimo_ing, NumByteLeggiPot, CalneZa.EvneZa.IsSigned(e.CustomConversionANDType)))
+        Dim xxxstringa3 As Double = (e.CustomScaling.Bintoing_X(slavemassimo_ing, NumByteLeggiPot, CalneZa.EvneZa.IsSigned(e.CustomConversionANDType)))
+        Dim xxxstringa_limi As Double = (e.CustomScaling.Bintoing_X(e.PotLimMinCustom_NOT_scaled, NumByteLeggiPot, CalneZa.EvneZa.IsSigned(e.CustomConversionANDType)))
+        Dim xxxstringa_limamx As Double = (e.CustomScaling.Bintoing_X(e.PotLimMaxCustom_NOT_scaled, NumByteLeggiPot, CalneZa.EvneZa.IsSigned(e.CustomConversionANDType)))
         ' Custom limits are compared with the structural bounds in engineering units. A limit
         ' outside them is replaced by the structural bound in stored form, so the custom range
         ' never exceeds the variable's own range.
-        If xxxstringa_limi < xxxstringa1 Then e.PotLimMinCustom_NOT_scaled = GallaNor.EvneZa.ForcePositive(e.PotMinStrutturale_ING_scaled, NumByteLeggiPot, GallaNor.EvneZa.IsSigned(e.CustomConversionANDType))
-        If xxxstringa_limamx > xxxstringa3 Then e.PotLimMaxCustom_NOT_scaled = GallaNor.EvneZa.ForcePositive(e.PotMaxStrutturale_ING_scaled, NumByteLeggiPot, GallaNor.EvneZa.IsSigned(e.CustomConversionANDType))
+        If xxxstringa_limi < xxxstringa1 Then e.PotLimMinCustom_NOT_scaled = CalneZa.EvneZa.ForcePositive(e.PotMinStrutturale_ING_scaled, NumByteLeggiPot, CalneZa.EvneZa.IsSigned(e.CustomConversionANDType))
+        If xxxstringa_limamx > xxxstringa3 Then e.PotLimMaxCustom_NOT_scaled = CalneZa.EvneZa.ForcePositive(e.PotMaxStrutturale_ING_scaled, NumByteLeggiPot, CalneZa.EvneZa.IsSigned(e.CustomConversionANDType))
 
         ApplyKnobRange(b, e)
 
@@ -485,8 +485,8 @@ ErrorHandler:
 
             ' Signed limits are converted with the mask 256 ^ bytes - 1 before the range is
             ' measured, so for 2 bytes the mask is 65535.
-            GallaNor.MathModule.CONV_COMP2_Limite_con_segno(xxxNEI_C_in1, CULng(Math.Pow(256, NumByteLeggiPot) - 1))
-            GallaNor.MathModule.CONV_COMP2_Limite_con_segno(xxxNEI_C_in3, CULng(Math.Pow(256, NumByteLeggiPot) - 1))
+            CalneZa.MathModule.CONV_COMP2_Limite_con_segno(xxxNEI_C_in1, CULng(Math.Pow(256, NumByteLeggiPot) - 1))
+            CalneZa.MathModule.CONV_COMP2_Limite_con_segno(xxxNEI_C_in3, CULng(Math.Pow(256, NumByteLeggiPot) - 1))
         End If
 
 
@@ -551,7 +551,7 @@ ErrorHandler:
 
                     dtRows = dtb.Select(q)
 
-                    GallaNor.CommonModuleAC.RiduciRigheInBaseACase2(dtRows, "FactoryName", channelId, isElf)
+                    CalneZa.CommonModuleAC.RiduciRigheInBaseACase2(dtRows, "FactoryName", channelId, isElf)
                 Else
 
                     Dim q As String = "(TabAdr=" & channelId & ")"
@@ -1190,12 +1190,12 @@ ErrorHandler:
                         Case 6 'potenziometro
                             If knob.PotSliderID <> 7 Then
                                 Dim signedFlag As String = "0"
-                                If GallaNor.EvneZa.IsSigned(knob.CustomConversionANDType) Then signedFlag = "1"
+                                If CalneZa.EvneZa.IsSigned(knob.CustomConversionANDType) Then signedFlag = "1"
                                 'il minimo e massimo devono essere interpretati come minimo compreso e massimo compreso
 
                                 Dim NumByteLeggiPot As Integer = AppContext.AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(knob, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(knob.DbMisBasePuro_get).ElfOriented)
-                                Dim slaveminimoCorrente_in As Double = knob.CustomScaling.Bintoing_X(GallaNor.EvneZa.ForcePositive(CDbl(knob.PotLimMinCustom_NOT_scaled), NumByteLeggiPot, GallaNor.EvneZa.IsSigned(knob.CustomConversionANDType)), NumByteLeggiPot, GallaNor.EvneZa.IsSigned(knob.CustomConversionANDType))
-                                Dim slavemassimoCorrente_in As Double = knob.CustomScaling.Bintoing_X(GallaNor.EvneZa.ForcePositive(CDbl(knob.PotLimMaxCustom_NOT_scaled), NumByteLeggiPot, GallaNor.EvneZa.IsSigned(knob.CustomConversionANDType)), NumByteLeggiPot, GallaNor.EvneZa.IsSigned(knob.CustomConversionANDType))
+                                Dim slaveminimoCorrente_in As Double = knob.CustomScaling.Bintoing_X(CalneZa.EvneZa.ForcePositive(CDbl(knob.PotLimMinCustom_NOT_scaled), NumByteLeggiPot, CalneZa.EvneZa.IsSigned(knob.CustomConversionANDType)), NumByteLeggiPot, CalneZa.EvneZa.IsSigned(knob.CustomConversionANDType))
+                                Dim slavemassimoCorrente_in As Double = knob.CustomScaling.Bintoing_X(CalneZa.EvneZa.ForcePositive(CDbl(knob.PotLimMaxCustom_NOT_scaled), NumByteLeggiPot, CalneZa.EvneZa.IsSigned(knob.CustomConversionANDType)), NumByteLeggiPot, CalneZa.EvneZa.IsSigned(knob.CustomConversionANDType))
 
                                 ' Thirteen comma-separated fields: G1, O1, G2, O2, byte count,
                                 ' signed flag, title, auxiliary text, three empty fields, then the
@@ -1203,16 +1203,16 @@ ErrorHandler:
                                 ' Commas and semicolons in the texts become "_" so they cannot
                                 ' break the separators. A later knob with the same slider
                                 ' overwrites an earlier one.
-                                sliderStrings(knob.PotSliderID) = GallaNor.StringModule.NUM_to_STRINGA_decimali_significativi(knob.CustomScaling.G1, 10S, ".") & _
-                                "," & GallaNor.StringModule.NUM_to_STRINGA_decimali_significativi(knob.CustomScaling.O1, 10S, ".") & _
-                                "," & GallaNor.StringModule.NUM_to_STRINGA_decimali_significativi(knob.CustomScaling.G2, 10S, ".") & _
-                                "," & GallaNor.StringModule.NUM_to_STRINGA_decimali_significativi(knob.CustomScaling.O2, 10S, ".") & _
+                                sliderStrings(knob.PotSliderID) = CalneZa.StringModule.NUM_to_STRINGA_decimali_significativi(knob.CustomScaling.G1, 10S, ".") & _
+                                "," & CalneZa.StringModule.NUM_to_STRINGA_decimali_significativi(knob.CustomScaling.O1, 10S, ".") & _
+                                "," & CalneZa.StringModule.NUM_to_STRINGA_decimali_significativi(knob.CustomScaling.G2, 10S, ".") & _
+                                "," & CalneZa.StringModule.NUM_to_STRINGA_decimali_significativi(knob.CustomScaling.O2, 10S, ".") & _
                                 "," & NumByteLeggiPot & _
                                 "," & signedFlag & _
                                 "," & Replace(Replace(knob.CustomTitle, ",", "_"), ";", "_") & _
                                 "," & Replace(Replace(knob.CustomAuxiliaryText, ",", "_"), ";", "_") & _
-                                ",,,," & GallaNor.StringModule.NUM_to_STRINGA_decimali_significativi(slaveminimoCorrente_in, 10S, ".") & _
-                                "," & GallaNor.StringModule.NUM_to_STRINGA_decimali_significativi(slavemassimoCorrente_in, 10S, ".")
+                                ",,,," & CalneZa.StringModule.NUM_to_STRINGA_decimali_significativi(slaveminimoCorrente_in, 10S, ".") & _
+                                "," & CalneZa.StringModule.NUM_to_STRINGA_decimali_significativi(slavemassimoCorrente_in, 10S, ".")
 
 
                             End If
