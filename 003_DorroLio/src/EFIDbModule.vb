@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
-Imports GallaNor
+Imports CalneZa
 Namespace Global.DorroLio
 
 ''' <summary>

@@ -4,7 +4,7 @@ Namespace Global.DorroLio
 Imports System.Drawing
 Imports System.IO
 Imports System.Windows.Forms
-Imports GallaNor
+Imports CalneZa
 Imports RemoteDeviceManagementInterface
 
 #End Region

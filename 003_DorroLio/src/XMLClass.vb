@@ -2,12 +2,12 @@ Imports System.IO.IsolatedStorage
 Imports System.Xml
 Imports System.IO
 Imports System.Windows.Forms
-Imports ecu = GallaNor.EvneZa
-Imports com = GallaNor.CommonModuleAC
-Imports ecs = GallaNor.BriraLix
-Imports fi = GallaNor.FileModule
-Imports xe = GallaNor.EvneZa
-Imports strmod = GallaNor.StringModule
+Imports ecu = CalneZa.EvneZa
+Imports com = CalneZa.CommonModuleAC
+Imports ecs = CalneZa.BriraLix
+Imports fi = CalneZa.FileModule
+Imports xe = CalneZa.EvneZa
+Imports strmod = CalneZa.StringModule
 Namespace Global.DorroLio
 
 Public Class XMLClass
@@ -360,7 +360,7 @@ Public Class XMLClass
             ''verifica formale campi delle tabelle del dataset''
             ''''''''''''''''''''''''''''''''''''''''''''''''''''''
             Try
-                Call GallaNor.DataSetUtilitiesModule.VerificaFormaleCampiDelleTabelleDelDataset(db)
+                Call CalneZa.DataSetUtilitiesModule.VerificaFormaleCampiDelleTabelleDelDataset(db)
             Catch ex As Exception
                 com.SuperDebugPrint("catch: " & ex.Message)
                 ecu.InstantErrorLog("Device XML read - can't verify db:" & XMLFIleName, True)
@@ -385,7 +385,7 @@ Public Class XMLClass
                     Dim priorItemPest = ""
                     Dim parolaOk As Boolean
                     While True
-                        Dim cmdsPAR As New GallaNor.CommonModuleAC.FrmCustomInputBox_var_type
+                        Dim cmdsPAR As New CalneZa.CommonModuleAC.FrmCustomInputBox_var_type
                         With cmdsPAR
                             .Prompt = "Password:"
                             .titolo = "Password"
@@ -395,7 +395,7 @@ Public Class XMLClass
                             .multiline = False
                             .ParolaMode = True
                         End With
-                        Dim myFrmcustominputbox = New GallaNor.frmCustomInputBox
+                        Dim myFrmcustominputbox = New CalneZa.frmCustomInputBox
                         myFrmcustominputbox.frmCustomInputBox_var = cmdsPAR
                         myFrmcustominputbox.caricoValori(Nothing, "")
                         myFrmcustominputbox.ShowDialog()
@@ -755,7 +755,7 @@ Public Class XMLClass
         If aptu Then
             If aptuP = "" Then
                 Do
-                    Dim cmdsPAR As New GallaNor.CommonModuleAC.FrmCustomInputBox_var_type
+                    Dim cmdsPAR As New CalneZa.CommonModuleAC.FrmCustomInputBox_var_type
                     With cmdsPAR
                         .Prompt = "Input password:"
                         .titolo = "Password"
@@ -765,7 +765,7 @@ Public Class XMLClass
                         .multiline = False
                         .ParolaMode = True
                     End With
-                    Dim myFrmcustominputbox = New GallaNor.frmCustomInputBox
+                    Dim myFrmcustominputbox = New CalneZa.frmCustomInputBox
                     myFrmcustominputbox.frmCustomInputBox_var = cmdsPAR
                     myFrmcustominputbox.caricoValori(Nothing, "")
                     myFrmcustominputbox.ShowDialog()
@@ -781,7 +781,7 @@ Public Class XMLClass
                 If aPav <> "" Then
                     Dim apav1 = ""
                     Do
-                        Dim cmdsPAR As New GallaNor.CommonModuleAC.FrmCustomInputBox_var_type
+                        Dim cmdsPAR As New CalneZa.CommonModuleAC.FrmCustomInputBox_var_type
                         With cmdsPAR
                             .Prompt = "Input password again:"
                             .titolo = "Password"
@@ -791,7 +791,7 @@ Public Class XMLClass
                             .multiline = False
                             .ParolaMode = True
                         End With
-                        Dim myFrmcustominputbox = New GallaNor.frmCustomInputBox
+                        Dim myFrmcustominputbox = New CalneZa.frmCustomInputBox
                         myFrmcustominputbox.frmCustomInputBox_var = cmdsPAR
                         myFrmcustominputbox.caricoValori(Nothing, "")
                         myFrmcustominputbox.ShowDialog()
@@ -882,7 +882,7 @@ Public Class XMLClass
             If successo Then
                 cpi = 14
                 bpi = 1
-                If GallaNor.MathModule.valore_dei_bit(buffer(cpi + 1), bpi, bpi, False) = 1 Then
+                If CalneZa.MathModule.valore_dei_bit(buffer(cpi + 1), bpi, bpi, False) = 1 Then
                     UtenteConAbilitazioni = True
                 Else
                     UtenteConAbilitazioni = False
