@@ -1,10 +1,9 @@
-Imports CalneZa
-Namespace Global.GallaNor
+Namespace Global.CalneZa
 
 ''' <summary>
 ''' What the tools know of one device (one DEVICE\*.XML, with or without a multi-device key): its
 ''' name and path, CAN identifiers, lines and bit rates, static-table address, ELF source and the
-''' variable memory map. Callers name it GallaNor.DeviceMapClass.
+''' variable memory map. Callers name it CalneZa.DeviceMapClass (GallaNor.DeviceMapClass before).
 ''' </summary>
 <Serializable()>
 Public Class DeviceMapClass
