@@ -1,4 +1,3 @@
-Namespace Global.DorroLio
 #Region "Imports"
 
 Imports System.Drawing
@@ -8,6 +7,7 @@ Imports CalneZa
 Imports RemoteDeviceManagementInterface
 
 #End Region
+Namespace Global.DorroLio
 
 #Region ""
 
