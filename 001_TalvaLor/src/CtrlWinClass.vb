@@ -221,7 +221,7 @@ Public Class CtrlWinClass
         Return clonedControl
     End Function
 
-    Public Function CanCommunicate(ByVal servernodeslist As BRISATIXServerNode) As Boolean
+    Public Function CanCommunicate(ByVal servernodeslist As ECTServerNode) As Boolean
         ' A failed last read blocks communication before the device table is consulted.
         If RisultatoUltimaLettura = False Then Return False 'in questo caso la variabile illeggibile è ancora settata per non aver provato una successiva lettura
 
@@ -229,16 +229,16 @@ Public Class CtrlWinClass
         ' only runs with a key known to exist.
         If Me.DbMisBasePuro_get = "" Then
             Return False
-        ElseIf servernodeslist.BRISATIXCommObj.DevIDVAR.ContainsKey(Me.DbMisBasePuro_get) = False Then
+        ElseIf servernodeslist.ECTCommObj.DevIDVAR.ContainsKey(Me.DbMisBasePuro_get) = False Then
             Return False
         Else
             ' True only when the device is listed and its static table start address is valid.
-            Return servernodeslist.BRISATIXCommObj.DevIDVAR(Me.DbMisBasePuro_get()).StaticTableStartAddress.IsOK()
+            Return servernodeslist.ECTCommObj.DevIDVAR(Me.DbMisBasePuro_get()).StaticTableStartAddress.IsOK()
         End If
     End Function
 
     'verifica che il dispositivo attuale sia in grado di comunicare, usato nella piattaforma di interfacciamento col device
-    Public Function NoCommunicationDictionaryID(ByVal is_connected_to_server As Boolean, ByVal isMyTurn As Boolean, ByVal servernode As BRISATIXServerNode, ByVal CalibrationPass_Ok As Boolean) As DisplayErrorReason
+    Public Function NoCommunicationDictionaryID(ByVal is_connected_to_server As Boolean, ByVal isMyTurn As Boolean, ByVal servernode As ECTServerNode, ByVal CalibrationPass_Ok As Boolean) As DisplayErrorReason
 
         ' Only the first matching cause is reported. Disconnection wins over the server lock, the
         ' lock over authorization, and authorization over an unknown address.
@@ -640,16 +640,16 @@ End Class
 
 Public Module EvneZa
 
-    Public Function GetIps(ByVal debugfile As Boolean) As List(Of BRISATIXServerNode)
+    Public Function GetIps(ByVal debugfile As Boolean) As List(Of ECTServerNode)
 
         '18/05/2011 tolto l'utilizzo della singola variabile globale semiinit e scritta direttamente nel file la stringa
-        Dim total_list As New List(Of BRISATIXServerNode)
+        Dim total_list As New List(Of ECTServerNode)
 
         Dim indirizzoip As String
         indirizzoip = CaricaIPClientDaRegistro("")
 
         ' The list always holds exactly one node, built from the address stored in the registry.
-        Dim newecthost As New BRISATIXServerNode(indirizzoip, debugfile)
+        Dim newecthost As New ECTServerNode(indirizzoip, debugfile)
 
         total_list.Add(newecthost)
 

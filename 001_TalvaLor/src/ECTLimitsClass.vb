@@ -1,5 +1,5 @@
 Imports DorroLio.ZenbeDor
-Imports DorroLio.EvmeLor
+Imports DorroLio, DorroLio.EvmeLor
 
 
 ''' <summary>

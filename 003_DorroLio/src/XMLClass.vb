@@ -1,7 +1,7 @@
 Imports System.IO.IsolatedStorage
 Imports System.Xml
 Imports System.IO
-Imports System.Windows.Forms
+Imports System.Windows.Forms, TalvaLor
 Imports ecu = CalneZa.EvneZa
 Imports com = CalneZa.CommonModuleAC
 Imports ecs = CalneZa.BriraLix

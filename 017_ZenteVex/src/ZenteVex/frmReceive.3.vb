@@ -88,13 +88,13 @@ Partial Public Class frmReceive
 
             DeviceSelection.DevicePropertyLoader.LoadDeviceProperties(MyadoDeviceDs, EnableTelaiErrore, MyRomFilePath, ComSelezionata)
 
-            CodiceDecimale = StartupModule.ComTab(0).BRISATIXCommObj.ContenutoCampoGetPassSt(MyadoDeviceDs)
+            CodiceDecimale = StartupModule.ComTab(0).ECTCommObj.ContenutoCampoGetPassSt(MyadoDeviceDs)
 
             'mantis 1718
-            Dim CpVersion As Short = StartupModule.ComTab(0).BRISATIXCommObj.DevIDVAR(ComSelezionata).CpVersion 'CpVersion
+            Dim CpVersion As Short = StartupModule.ComTab(0).ECTCommObj.DevIDVAR(ComSelezionata).CpVersion 'CpVersion
 
             Dim MyString As String
-            MyString = StartupModule.ComTab(0).BRISATIXCommObj.ContenutoCampoCsiFromOpenedDatabase(MyadoDeviceDs)
+            MyString = StartupModule.ComTab(0).ECTCommObj.ContenutoCampoCsiFromOpenedDatabase(MyadoDeviceDs)
             Dim MyDtMemoryMap As DataTable = MyadoDeviceDs.Tables("MemoryMap")
             Dim MycalibrRowArray() As DataRow = MyadoDeviceDs.Tables("MemoryMap").Select("CalibrationType=" & Str(DeviceGridHelper.LastByteValue), "Counter ASC")
             Dim ThrowAwayRowsArrayDeviceNew_D As DataRow() = {}
@@ -115,9 +115,9 @@ Partial Public Class frmReceive
             'mantis 2857
             _pathText = DeviceGridHelper.GetFileExtensionByType(MyadoDeviceDs, DeviceGridHelper.LastByteValue)
 
-            If StartupModule.ComTab(0).BRISATIXCommObj.SCO_get_indirizzo_inizio_tab_statica(JalriRia.MainFormController._isDeviceMode, ComSelezionata, False, True).IsOK = False Then
+            If StartupModule.ComTab(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(JalriRia.MainFormController._isDeviceMode, ComSelezionata, False, True).IsOK = False Then
                 'errore nella selezionata della tabella standard
-                StartupModule.ComTab(0).BRISATIXCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, "", False)
+                StartupModule.ComTab(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, "", False)
                 MyadoDeviceDs.Dispose()
                 Exit Sub
 
@@ -126,16 +126,16 @@ Partial Public Class frmReceive
             If MyDtMemoryMap.Columns.Contains("XA_AMMStartAddress") = True Then
                 ' The first calibration row by Counter gives the initial block start. The
                 ' readable-calibration branch below uses it to derive the end address.
-                MyAddressBlockStartIniziale = StartupModule.ComTab(0).BRISATIXCommObj.Get_XA_AMMStartAddress(JalriRia.MainFormController._isDeviceMode, ComSelezionata, MycalibrRowArray(0), "XA_AMMStartAddress")
+                MyAddressBlockStartIniziale = StartupModule.ComTab(0).ECTCommObj.Get_XA_AMMStartAddress(JalriRia.MainFormController._isDeviceMode, ComSelezionata, MycalibrRowArray(0), "XA_AMMStartAddress")
                 If MyAddressBlockStartIniziale.IsOK = False Then
                     'errore nella selezionata della tabella standard
-                    StartupModule.ComTab(0).BRISATIXCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_FirstCalibration_Address", StartupModule.LanguageCode, Nothing), False)
+                    StartupModule.ComTab(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_FirstCalibration_Address", StartupModule.LanguageCode, Nothing), False)
                     MyadoDeviceDs.Dispose()
                     Exit Sub
                 End If
             End If
 
-            ReadableCalibration = StartupModule.ComTab(0).BRISATIXCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(MycalibrRowArray(0), ComSelezionata, CalneZa.EvneZa.ContenutoCampoStpp(MyString), CodiceDecimale <> "", MyAddressFirstCalibration)
+            ReadableCalibration = StartupModule.ComTab(0).ECTCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(MycalibrRowArray(0), ComSelezionata, CalneZa.EvneZa.ContenutoCampoStpp(MyString), CodiceDecimale <> "", MyAddressFirstCalibration)
 
 
             Dim blnBinaryFormatEnable As Boolean = False
@@ -148,18 +148,18 @@ Partial Public Class frmReceive
             End If
 
             If MyDtMemoryMap.Columns.Contains("XA_AMMStartAddress") = True Then
-                MyAddressBlockStart = StartupModule.ComTab(0).BRISATIXCommObj.Get_XA_AMMStartAddress(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), "XA_AMMStartAddress")
+                MyAddressBlockStart = StartupModule.ComTab(0).ECTCommObj.Get_XA_AMMStartAddress(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), "XA_AMMStartAddress")
                 If MyAddressBlockStart.IsOK = False Then
                     'errore nella selezionata della tabella standard
-                    StartupModule.ComTab(0).BRISATIXCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, "", False)
+                    StartupModule.ComTab(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, "", False)
                     MyadoDeviceDs.Dispose()
                     Exit Sub
                 End If
             End If
 
-            If StartupModule.ComTab(0).BRISATIXCommObj.GetLunghezzaTabella(JalriRia.MainFormController._isDeviceMode, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), ComSelezionata, "XA_AMMStartAddress", "XA_AMMStopAddress", "XAV_SizeValue", LunghezzaTabella) = False Then
+            If StartupModule.ComTab(0).ECTCommObj.GetLunghezzaTabella(JalriRia.MainFormController._isDeviceMode, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), ComSelezionata, "XA_AMMStartAddress", "XA_AMMStopAddress", "XAV_SizeValue", LunghezzaTabella) = False Then
                 'errore ricavo lunghezza
-                StartupModule.ComTab(0).BRISATIXCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_CalibrationSize", StartupModule.LanguageCode, Nothing), False)
+                StartupModule.ComTab(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_CalibrationSize", StartupModule.LanguageCode, Nothing), False)
                 MyadoDeviceDs.Dispose()
                 Exit Sub
             End If
@@ -189,7 +189,7 @@ Partial Public Class frmReceive
             If ReadableCalibration = True Then
                 'errore ricavo hiLwAddress parola di ascii dell'inizio della calibrazione
                 If MyAddressFirstCalibration.IsOK = False Then
-                    StartupModule.ComTab(0).BRISATIXCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_FirstCalibration_Address", StartupModule.LanguageCode, Nothing), False)
+                    StartupModule.ComTab(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_FirstCalibration_Address", StartupModule.LanguageCode, Nothing), False)
                     MyadoDeviceDs.Dispose()
                     Exit Sub
                 End If
@@ -223,9 +223,9 @@ Partial Public Class frmReceive
                 If ReadableCalibrationDownload Then
                     ' The map must be opened before a readable calibration can be read. A failure
                     ' aborts with the ReadableCalibration message.
-                    If StartupModule.ComTab(0).BRISATIXCommObj.ApriMappa(ComSelezionata, CodiceDecimale, IndiceEffettivo, JalriRia.MainFormController._isDeviceMode) = False Then
+                    If StartupModule.ComTab(0).ECTCommObj.ApriMappa(ComSelezionata, CodiceDecimale, IndiceEffettivo, JalriRia.MainFormController._isDeviceMode) = False Then
                         'errore nel cambio di mappa cma22
-                        StartupModule.ComTab(0).BRISATIXCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_ReadableCalibration", StartupModule.LanguageCode, Nothing), False)
+                        StartupModule.ComTab(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_ReadableCalibration", StartupModule.LanguageCode, Nothing), False)
                         MyadoDeviceDs.Dispose()
                         Exit Sub
                     End If
@@ -440,10 +440,10 @@ Partial Public Class frmReceive
                                     ' Both Yes and Ok proceed.
                                     If intRisposta = MsgBoxResult.Yes Or intRisposta = MsgBoxResult.Ok Then
                                         NomeCampo = "XAV_OffsetTypeMapValue"
-                                        StartupModule.ComTab(0).BRISATIXCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, MyaddressOffsetMap)
+                                        StartupModule.ComTab(0).ECTCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, MyaddressOffsetMap)
                                         Dim MyAddressLearn As CalneZa.AddressS
                                         Dim MyValoreLetto As UInt64 = MyMapType
-                                        StartupModule.ComTab(0).BRISATIXCommObj.SCO_ReadDataCAN(JalriRia.MainFormController._isDeviceMode, ComSelezionata, MyaddressOffsetMap, 1, ReadDataLength, MyValoreLetto, BufferRicevuto)
+                                        StartupModule.ComTab(0).ECTCommObj.SCO_ReadDataCAN(JalriRia.MainFormController._isDeviceMode, ComSelezionata, MyaddressOffsetMap, 1, ReadDataLength, MyValoreLetto, BufferRicevuto)
                                         'mantis 2740
                                         numberOfBrkT = 1 'default value in non class 2 devices
                                         ' Map type 2 uses a single 3D table. Its address goes into
@@ -451,7 +451,7 @@ Partial Public Class frmReceive
                                         ' is read from the row when the column exists.
                                         If MyMapType = 2 Then
                                             NomeCampo = "XAV_OffsetTInjMap3DValue"
-                                            If StartupModule.ComTab(0).BRISATIXCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, MyaddressTinj3D) Then
+                                            If StartupModule.ComTab(0).ECTCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, MyaddressTinj3D) Then
                                                 TinjMapValues = New Integer(0) {}
                                                 TinjMapValues(0) = 1
                                                 KnockNLMapValues = New Integer(0) {}
@@ -485,7 +485,7 @@ Partial Public Class frmReceive
                                             KnockLearningOffetChiamataSWNZ = 1
                                         End If
                                         MyAddressLearn = New CalneZa.AddressS
-                                        StartupModule.ComTab(0).BRISATIXCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), "XA_LearnStartAddress", LearnStartAddress)
+                                        StartupModule.ComTab(0).ECTCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), "XA_LearnStartAddress", LearnStartAddress)
                                         MyAddressLearn.SetAddress(LearnStartAddress)
                                         EFFETTUARE_CORREZIONI_DI_LEARN(NomeFileCalibrazione, blnBinaryFormatEnable, TipoRecordS + 2, ComSelezionata, MyRomFilePath, Trim(Me.DescriptorsList.Items(MyIndexDescrittore).ToString), MyAddressBlockStart.ReadOnlyAddressValue, MyAddressLearn.ReadOnlyAddressValue, CInt(Val(ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1)("OffsetTInjLim"))), CInt(Val(ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1)("OffsetTInjLearn"))), CInt(Val(ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1)("NumBrkX"))), CInt(Val(ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1)("NumBrkY"))), numberOfBrkT, TinjMapValues, KnockNLMapValues, CpVersion, KnockLearningOffetChiamataSWBITS, KnockLearningOffetChiamataSWNZ, AggiornaIntestazione, Buffer)
                                     End If
@@ -512,8 +512,8 @@ Partial Public Class frmReceive
                                             Dim xdnMemoryAddSWDataset As String = ""
                                             Dim MyBoostAddress As UInt64
 
-                                            StartupModule.ComTab(0).BRISATIXCommObj.GetOffLineAddressFromDbAndField(StartupModule.ComTab(0).BRISATIXCommObj.DevIDVAR(ComSelezionata).ElfOriented, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, xdnMemoryAddSWDataset, OffLineOffset, -1)
-                                            StartupModule.ComTab(0).BRISATIXCommObj.SCO_get_valore_da_posizione_tab_statica(True, ComSelezionata, xdnMemoryAddSWDataset, MyBoostAddress)
+                                            StartupModule.ComTab(0).ECTCommObj.GetOffLineAddressFromDbAndField(StartupModule.ComTab(0).ECTCommObj.DevIDVAR(ComSelezionata).ElfOriented, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, xdnMemoryAddSWDataset, OffLineOffset, -1)
+                                            StartupModule.ComTab(0).ECTCommObj.SCO_get_valore_da_posizione_tab_statica(True, ComSelezionata, xdnMemoryAddSWDataset, MyBoostAddress)
 
                                             ' The map address is the static-table value plus both
                                             ' breakpoint counts. For example, &H4000 + 8 + 6 =
@@ -521,7 +521,7 @@ Partial Public Class frmReceive
                                             MyBoostAddress = MyBoostAddress + NumBrkXBoost + NumBrkYBoost
 
                                             NomeCampo = "XAV_OffsetBoostMapValue"
-                                            StartupModule.ComTab(0).BRISATIXCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, BoostLearningOffet)
+                                            StartupModule.ComTab(0).ECTCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, BoostLearningOffet)
                                             Dim XA_StartCalib As UInt64 = MyAddressBlockStart.ReadOnlyAddressValue
                                             Dim MyDescrittoreBoost As String = ""
                                             If MyIndexDescrittore >= 0 Then MyDescrittoreBoost = Trim(Me.DescriptorsList.Items(MyIndexDescrittore).ToString)
@@ -551,7 +551,7 @@ Partial Public Class frmReceive
                                         ' When the device is not LSBMSB, the bytes are reversed
                                         ' into device order before they are written into the
                                         ' buffer.
-                                        If StartupModule.ComTab(0).BRISATIXCommObj.DevIDVAR(ComSelezionata).LSBMSB Then
+                                        If StartupModule.ComTab(0).ECTCommObj.DevIDVAR(ComSelezionata).LSBMSB Then
                                         Else
                                             Array.Reverse(MyDescrittoreCheckSum)
                                         End If
@@ -562,7 +562,7 @@ Partial Public Class frmReceive
 
                                         Call CalneZa.ECTCalibrationMethods.LeggiCheckSumBufferTabella(Buffer, MemoryPositionCheckSum, MyCheckSumDescrittore.lunghezza_in_bytes.QByte, MyCheckSumDescrittore.byte_inizio.QByte)
 
-                                        If StartupModule.ComTab(0).BRISATIXCommObj.DevIDVAR(ComSelezionata).LSBMSB Then
+                                        If StartupModule.ComTab(0).ECTCommObj.DevIDVAR(ComSelezionata).LSBMSB Then
                                         Else
                                             Array.Reverse(MemoryPositionCheckSum)
                                         End If

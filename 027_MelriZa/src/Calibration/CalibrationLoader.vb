@@ -45,7 +45,7 @@ Module CalibrationLoader
 
         Exists = False
         Call TalvaLor.DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog,
-                                                   AppContext.AppContext.Channels(0).BRISATIXCommObj,
+                                                   AppContext.AppContext.Channels(0).ECTCommObj,
                                                    ClientHelpers.ClientUtilityModule.DeviceKeyList,
                                                    W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible,
                                                    Exists,
@@ -54,9 +54,9 @@ Module CalibrationLoader
                                                    W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset,
                                                    W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted,
                                                    NomeDevice, Filename)
-        AppContext.AppContext.Channels(0).BRISATIXCommObj.SCO_get_indirizzo_inizio_tab_statica(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, Filename, True, True)
-        CalibrationInfoType.ContenutoCampoPerAperturaMappa = AppContext.AppContext.Channels(0).BRISATIXCommObj.ContenutoCampoGetPassSt(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
-        CalibrationInfoType.ContenutoCampoMapDcp = AppContext.AppContext.Channels(0).BRISATIXCommObj.ContenutoCampoCsiFromOpenedDatabase(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
+        AppContext.AppContext.Channels(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, Filename, True, True)
+        CalibrationInfoType.ContenutoCampoPerAperturaMappa = AppContext.AppContext.Channels(0).ECTCommObj.ContenutoCampoGetPassSt(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
+        CalibrationInfoType.ContenutoCampoMapDcp = AppContext.AppContext.Channels(0).ECTCommObj.ContenutoCampoCsiFromOpenedDatabase(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
         CalibrationInfoType.DescriptorCategory = DescriptorCategory
 
         ' Rows for this category are sorted by Counter, so dati_documento(0) is the lowest-counter
@@ -74,7 +74,7 @@ Module CalibrationLoader
         If (editableRows.Length = 0) Then Exit Sub
 
         'Carica vettore indirizzi assoluti
-        CalibrationInfoType.IndirizzoAssolutoInizioTab1 = AppContext.AppContext.Channels(0).BRISATIXCommObj.Get_XA_AMMStartAddress(inizializza_dati, Filename, dati_documento(0), "XA_AMMStartAddress")
+        CalibrationInfoType.IndirizzoAssolutoInizioTab1 = AppContext.AppContext.Channels(0).ECTCommObj.Get_XA_AMMStartAddress(inizializza_dati, Filename, dati_documento(0), "XA_AMMStartAddress")
         If Not CalibrationInfoType.IndirizzoAssolutoInizioTab1.IsOK Then
             Exit Sub
         End If
@@ -98,12 +98,12 @@ Module CalibrationLoader
             CalibrationInfoType.ReadOnlyFlag = False
         End If
         CalibrationInfoType.DD_ByteUpdateDelay = DorroLio.ZenbeDor.ByteUpdateDelayFromOpenedDatabase(editableRows(selected_table - 1), "")
-        CalibrationInfoType.IndirizzoAssolutoInizioTabSelezionata = AppContext.AppContext.Channels(0).BRISATIXCommObj.Get_XA_AMMStartAddress(inizializza_dati, Filename, editableRows(selected_table - 1), "XA_AMMStartAddress")
+        CalibrationInfoType.IndirizzoAssolutoInizioTabSelezionata = AppContext.AppContext.Channels(0).ECTCommObj.Get_XA_AMMStartAddress(inizializza_dati, Filename, editableRows(selected_table - 1), "XA_AMMStartAddress")
         If Not CalibrationInfoType.IndirizzoAssolutoInizioTabSelezionata.IsOK Then
             Exit Sub
         End If
 
-        If Not AppContext.AppContext.Channels(0).BRISATIXCommObj.GetLunghezzaTabella(
+        If Not AppContext.AppContext.Channels(0).ECTCommObj.GetLunghezzaTabella(
                                                                                                             inizializza_dati,
                                                                                                             editableRows(selected_table - 1),
                                                                                                             Filename,
@@ -113,7 +113,7 @@ Module CalibrationLoader
                                                                                                             CalibrationInfoType.num_bytes_tabella) Then Exit Sub
 
         'Check parola Write Only------------------------------------------------------------------
-        CalibrationInfoType.Parola_richiesta = AppContext.AppContext.Channels(0).BRISATIXCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(editableRows(selected_table - 1), Filename, CalneZa.EvneZa.ContenutoCampoStpp(CalibrationInfoType.ContenutoCampoMapDcp), Not (CalibrationInfoType.ContenutoCampoPerAperturaMappa = ""), CalibrationInfoType.IndirizzoAssolutoWwTab1)
+        CalibrationInfoType.Parola_richiesta = AppContext.AppContext.Channels(0).ECTCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(editableRows(selected_table - 1), Filename, CalneZa.EvneZa.ContenutoCampoStpp(CalibrationInfoType.ContenutoCampoMapDcp), Not (CalibrationInfoType.ContenutoCampoPerAperturaMappa = ""), CalibrationInfoType.IndirizzoAssolutoWwTab1)
         If CalibrationInfoType.Parola_richiesta Then
             ' A password is required but its address is unreadable: message 32 is shown and
             ' loading stops.
@@ -145,7 +145,7 @@ Module CalibrationLoader
 
             If AppContext.AppContext.GridFilterService.Check_Parola_Tabelle(DirectCast(AppContext.AppContext.MainWindow, Form).Text,
                                W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible,
-                               AppContext.AppContext.Channels(0).BRISATIXCommObj,
+                               AppContext.AppContext.Channels(0).ECTCommObj,
                                Filename,
                                CalibrationInfoType.IndirizzoAssolutoWwTabSelezionata.ReadOnlyAddressValue(),
                                selected_table,
@@ -156,7 +156,7 @@ Module CalibrationLoader
                                reset) Then
                 CalibrationInfoType.Parola_Ok = True
                 Dim enable_reset As Boolean
-                enable_reset = AppContext.AppContext.Channels(0).BRISATIXCommObj.ApriMappa(Filename, CalibrationInfoType.ContenutoCampoPerAperturaMappa, CShort(selected_table), inizializza_dati)
+                enable_reset = AppContext.AppContext.Channels(0).ECTCommObj.ApriMappa(Filename, CalibrationInfoType.ContenutoCampoPerAperturaMappa, CShort(selected_table), inizializza_dati)
 
                 ' reset is read after Check_Parola_Tabelle; when set, the password change is
                 ' announced for this category and table.

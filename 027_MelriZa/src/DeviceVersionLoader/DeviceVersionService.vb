@@ -30,7 +30,7 @@ Namespace DeviceVersionLoader
                         ctrlWin.DbMisBasePuro_set(App.DeviceStatus.CalibrationTools.CalibrationDescriptor)
                         ' ctrlWin is a new instance, so the source address is resolved again here,
                         ' and its size comes back through variableSize.
-                        ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible) = AppContext.AppContext.Connections(0).BRISATIXCommObj.IndirizzoSToAssolutoDaContenuto(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, App.DeviceStatus.CalibrationTools.CalibrationDescriptor, "", "", App.DeviceStatus.CalibrationTools.CalibrationSourceDevice, variableSize)
+                        ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible) = AppContext.AppContext.Connections(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, App.DeviceStatus.CalibrationTools.CalibrationDescriptor, "", "", App.DeviceStatus.CalibrationTools.CalibrationSourceDevice, variableSize)
                         ' If the address does not resolve, nothing is written and no message is
                         ' shown.
                         If ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).IsOK() Then
@@ -45,19 +45,19 @@ Namespace DeviceVersionLoader
                             Select Case versionCount
                                 Case 0
                                     versionCount = 1
-                                    AppContext.AppContext.Connections(0).BRISATIXCommObj.WriteCAN_numero_versioni(App.DeviceStatus.CalibrationTools.CalibrationDescriptor, ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).ReadOnlyAddressValue(), versionCount, ctrlWin.VarAddressAndSize.VarSource.VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible), AppContext.AppContext.Connections(0).BRISATIXCommObj.DevIDVAR(App.DeviceStatus.CalibrationTools.CalibrationDescriptor).LSBMSB)
+                                    AppContext.AppContext.Connections(0).ECTCommObj.WriteCAN_numero_versioni(App.DeviceStatus.CalibrationTools.CalibrationDescriptor, ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).ReadOnlyAddressValue(), versionCount, ctrlWin.VarAddressAndSize.VarSource.VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible), AppContext.AppContext.Connections(0).ECTCommObj.DevIDVAR(App.DeviceStatus.CalibrationTools.CalibrationDescriptor).LSBMSB)
                                 Case 1
                                     versionCount = 2
-                                    AppContext.AppContext.Connections(0).BRISATIXCommObj.WriteCAN_numero_versioni(App.DeviceStatus.CalibrationTools.CalibrationDescriptor, ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).ReadOnlyAddressValue(), versionCount, ctrlWin.VarAddressAndSize.VarSource.VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible), AppContext.AppContext.Connections(0).BRISATIXCommObj.DevIDVAR(App.DeviceStatus.CalibrationTools.CalibrationDescriptor).LSBMSB)
+                                    AppContext.AppContext.Connections(0).ECTCommObj.WriteCAN_numero_versioni(App.DeviceStatus.CalibrationTools.CalibrationDescriptor, ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).ReadOnlyAddressValue(), versionCount, ctrlWin.VarAddressAndSize.VarSource.VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible), AppContext.AppContext.Connections(0).ECTCommObj.DevIDVAR(App.DeviceStatus.CalibrationTools.CalibrationDescriptor).LSBMSB)
                                 Case 2
                                     versionCount = 0
-                                    AppContext.AppContext.Connections(0).BRISATIXCommObj.WriteCAN_numero_versioni(App.DeviceStatus.CalibrationTools.CalibrationDescriptor, ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).ReadOnlyAddressValue(), versionCount, ctrlWin.VarAddressAndSize.VarSource.VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible), AppContext.AppContext.Connections(0).BRISATIXCommObj.DevIDVAR(App.DeviceStatus.CalibrationTools.CalibrationDescriptor).LSBMSB)
+                                    AppContext.AppContext.Connections(0).ECTCommObj.WriteCAN_numero_versioni(App.DeviceStatus.CalibrationTools.CalibrationDescriptor, ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).ReadOnlyAddressValue(), versionCount, ctrlWin.VarAddressAndSize.VarSource.VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible), AppContext.AppContext.Connections(0).ECTCommObj.DevIDVAR(App.DeviceStatus.CalibrationTools.CalibrationDescriptor).LSBMSB)
                             End Select
                         End If
                     Else
                         ' Also shown when ReadStaticTableAddress found no device name or source
                         ' device, since both cases set enableError.
-                        AppContext.AppContext.Connections(0).BRISATIXCommObj.MessaggioProblemaComunicazione(App.DeviceStatus.CalibrationTools.CalibrationDescriptor, AppContext.AppContext.MenuDatabase, CInt(W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel), CalneZa.EvneZa.VoceDiDatabaseMenu(AppContext.AppContext.MenuDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_Learn", W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName, Nothing), False)
+                        AppContext.AppContext.Connections(0).ECTCommObj.MessaggioProblemaComunicazione(App.DeviceStatus.CalibrationTools.CalibrationDescriptor, AppContext.AppContext.MenuDatabase, CInt(W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel), CalneZa.EvneZa.VoceDiDatabaseMenu(AppContext.AppContext.MenuDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_Learn", W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName, Nothing), False)
                     End If
                 End If
             End If
@@ -80,9 +80,9 @@ Namespace DeviceVersionLoader
             Dim memoryMapData As New DataSet
             Dim isStaticDevice As Boolean
             If AppContext.AppContext.DeviceCatalog.MyReadXML_device_MACRO(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, memoryMapData, App.DeviceStatus.CalibrationTools.CalibrationDeviceName, isMacroDevice, 0, False, False, 0, 0, True, isStaticDevice, False, False) Then
-                TalvaLor.DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Connections(0).BRISATIXCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, False, True, True, memoryMapData, isStaticDevice, App.DeviceStatus.CalibrationTools.CalibrationDeviceName, deviceDescriptor)
+                TalvaLor.DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Connections(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, False, True, True, memoryMapData, isStaticDevice, App.DeviceStatus.CalibrationTools.CalibrationDeviceName, deviceDescriptor)
                 App.DeviceStatus.CalibrationTools.CalibrationDescriptor = deviceDescriptor
-                App.DeviceStatus.CalibrationTools.AlphaLevel = AppContext.AppContext.Connections(0).BRISATIXCommObj.DevIDVAR(deviceDescriptor).CpVersion
+                App.DeviceStatus.CalibrationTools.AlphaLevel = AppContext.AppContext.Connections(0).ECTCommObj.DevIDVAR(deviceDescriptor).CpVersion
                 ' Of the rows with CalibrationType=1, the one with the lowest Counter supplies
                 ' both addresses.
                 Dim calibrationRows() As DataRow = memoryMapData.Tables("MemoryMap").Select("CalibrationType=1", "Counter ASC")
@@ -133,10 +133,10 @@ Namespace DeviceVersionLoader
                 Dim savedStaticTableAddress As New CalneZa.AddressS
                 ' Captured before any address is resolved and written back just before the status
                 ' read, so that read sees the start address held on entry.
-                savedStaticTableAddress = AppContext.AppContext.Connections(0).BRISATIXCommObj.DevIDVAR(App.DeviceStatus.CalibrationTools.CalibrationDescriptor).StaticTableStartAddress
+                savedStaticTableAddress = AppContext.AppContext.Connections(0).ECTCommObj.DevIDVAR(App.DeviceStatus.CalibrationTools.CalibrationDescriptor).StaticTableStartAddress
                 If App.DeviceStatus.CalibrationTools.CalibrationSourceDevice <> "" Then
                     ctrlWin.DbMisBasePuro_set(App.DeviceStatus.CalibrationTools.CalibrationDescriptor)
-                    ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible) = AppContext.AppContext.Connections(0).BRISATIXCommObj.IndirizzoSToAssolutoDaContenuto(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, App.DeviceStatus.CalibrationTools.CalibrationDescriptor, "", "", App.DeviceStatus.CalibrationTools.CalibrationSourceDevice, variableSize)
+                    ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible) = AppContext.AppContext.Connections(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, App.DeviceStatus.CalibrationTools.CalibrationDescriptor, "", "", App.DeviceStatus.CalibrationTools.CalibrationSourceDevice, variableSize)
                     enableError = Not ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).IsOK()
                     If Not enableError Then
                         ctrlWin.VarAddressAndSize.VarSource.VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible) = variableSize
@@ -146,7 +146,7 @@ Namespace DeviceVersionLoader
                         AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(App.DeviceStatus.CalibrationTools.CalibrationDeviceName, mainDevice, baseForm, completeForm)
                         ctrlWin.DbMis_set(mainDevice, baseForm, completeForm)
                         Dim versionBuffer(-1) As Byte
-                        readOk = AppContext.AppContext.Connections(0).BRISATIXCommObj.SCO_ReadDataCAN(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, App.DeviceStatus.CalibrationTools.CalibrationDescriptor, ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).ReadOnlyAddressValue(), ctrlWin.VarAddressAndSize.VarSource.VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible), bytesRead, versionCount, versionBuffer)
+                        readOk = AppContext.AppContext.Connections(0).ECTCommObj.SCO_ReadDataCAN(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, App.DeviceStatus.CalibrationTools.CalibrationDescriptor, ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).ReadOnlyAddressValue(), ctrlWin.VarAddressAndSize.VarSource.VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible), bytesRead, versionCount, versionBuffer)
                         enableError = Not readOk
                     End If
                 End If
@@ -155,16 +155,16 @@ Namespace DeviceVersionLoader
                 staticTableValue = 0
                 statusAddress = 0
                 ctrlWin.DbMisBasePuro_set(App.DeviceStatus.CalibrationTools.CalibrationDescriptor)
-                ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible) = AppContext.AppContext.Connections(0).BRISATIXCommObj.IndirizzoSToAssolutoDaContenuto(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, App.DeviceStatus.CalibrationTools.CalibrationDescriptor, "", "", App.DeviceStatus.CalibrationTools.CalibrationObjectGuid, variableSize)
+                ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible) = AppContext.AppContext.Connections(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, App.DeviceStatus.CalibrationTools.CalibrationDescriptor, "", "", App.DeviceStatus.CalibrationTools.CalibrationObjectGuid, variableSize)
                 statusError = Not ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).IsOK()
                 If Not statusError Then
                     ctrlWin.VarAddressAndSize.VarSource.VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible) = variableSize
-                    AppContext.AppContext.Connections(0).BRISATIXCommObj.DevIDVAR(App.DeviceStatus.CalibrationTools.CalibrationDescriptor).StaticTableStartAddress = savedStaticTableAddress
+                    AppContext.AppContext.Connections(0).ECTCommObj.DevIDVAR(App.DeviceStatus.CalibrationTools.CalibrationDescriptor).StaticTableStartAddress = savedStaticTableAddress
                     statusAddress = ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).ReadOnlyAddressValue()
                     Dim statusBuffer(-1) As Byte
                     ' Reads a fixed 1 byte, whereas the version read uses the resolved variable
                     ' size.
-                    readOk = AppContext.AppContext.Connections(0).BRISATIXCommObj.SCO_ReadDataCAN(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, App.DeviceStatus.CalibrationTools.CalibrationDescriptor, statusAddress, 1, bytesRead, staticTableValue, statusBuffer)
+                    readOk = AppContext.AppContext.Connections(0).ECTCommObj.SCO_ReadDataCAN(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, App.DeviceStatus.CalibrationTools.CalibrationDescriptor, statusAddress, 1, bytesRead, staticTableValue, statusBuffer)
                     statusError = Not readOk
                 End If
                 ' Stays 0 when the version address did not resolve.

@@ -205,7 +205,7 @@ Partial Public Class frmProperties
             NumElfo = ""
             ' The index in brackets is appended only for variables that are not ElfOriented. The
             ' lookup always goes through the first device.
-            If AppContext.Devices(0).BRISATIXCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented = False Then NumElfo = " [" & Trim(Str(FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex)) & "]"
+            If AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented = False Then NumElfo = " [" & Trim(Str(FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex)) & "]"
 
             .Rows(1).Cells(_valueColumn).Value = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName & NumElfo
 

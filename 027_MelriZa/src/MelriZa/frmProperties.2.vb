@@ -81,7 +81,7 @@ Partial Public Class frmProperties
                         If dispMan.ItemControllers(ctrlW1.windowindex).CountSelected() = 1 Then
                             ' The flag is always read from the first device, whatever window the
                             ' control is on.
-                            If AppContext.AppContext.CTRLDevice(0).BRISATIXCommObj.DevIDVAR(nomedevice).ElfOriented Then
+                            If AppContext.AppContext.CTRLDevice(0).ECTCommObj.DevIDVAR(nomedevice).ElfOriented Then
                                 Select Case ctrlW1.tipo
                                     Case 11, 13
                                         ' The source device name is taken from row 3 of the main
@@ -92,7 +92,7 @@ Partial Public Class frmProperties
                                         ' leaves the sizes as they were.
                                         Dim firstsize1 As Integer = ctrlW1.VarAddressAndSize.VarSource.VariableDesignedSize(dispMan.IsGridVisible)
                                         Dim firstsize2 As Integer = ctrlW1.VarAddressAndSize.VarSource.CustomSize(dispMan.IsGridVisible)
-                                        ctrlW1.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.AppContext.CTRLDevice(0).BRISATIXCommObj, _
+                                        ctrlW1.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.AppContext.CTRLDevice(0).ECTCommObj, _
                                                                                         nomedevice, dispMan.IsGridVisible, SorgnDevice, 0)
                                         ctrlW1.VarAddressAndSize.VarSource.VariableDesignedSize(dispMan.IsGridVisible) = firstsize1
                                         ctrlW1.VarAddressAndSize.VarSource.CustomSize(dispMan.IsGridVisible) = firstsize2
@@ -107,7 +107,7 @@ Partial Public Class frmProperties
                                         Dim SorgnDevice As String = Me._mainGrid.Rows(3).Cells(Me.selcol).Value
                                         Dim firstsize1 As Integer = ctrlW1.VarAddressAndSize.VarSource.VariableDesignedSize(dispMan.IsGridVisible)
                                         Dim firstsize2 As Integer = ctrlW1.VarAddressAndSize.VarSource.CustomSize(dispMan.IsGridVisible)
-                                        ctrlW1.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.AppContext.CTRLDevice(0).BRISATIXCommObj, _
+                                        ctrlW1.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.AppContext.CTRLDevice(0).ECTCommObj, _
                                                                                         nomedevice, dispMan.IsGridVisible, SorgnDevice, 0)
                                         ctrlW1.VarAddressAndSize.VarSource.VariableDesignedSize(dispMan.IsGridVisible) = firstsize1
                                         ctrlW1.VarAddressAndSize.VarSource.CustomSize(dispMan.IsGridVisible) = firstsize2

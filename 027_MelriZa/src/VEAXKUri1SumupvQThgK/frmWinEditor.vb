@@ -149,7 +149,7 @@ Partial Friend Class frmWinEditor
             Case 512, 768, 1280
                 'interrogo il flag ElfOriented per vedere se visualizzare o meno lo slider
                 If MyctrlWin.DbMisBasePuro <> "" Then
-                    Dim NFV As Integer = AppContext.AllDevices(0).BRISATIXCommObj.NumeroByteFiltratoPerVarPotenziometro(MyctrlWin, AppContext.AllDevices(0).BRISATIXCommObj.DevIDVAR.Item(MyctrlWin.DbMisBasePuro).ElfOriented)
+                    Dim NFV As Integer = AppContext.AllDevices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(MyctrlWin, AppContext.AllDevices(0).ECTCommObj.DevIDVAR.Item(MyctrlWin.DbMisBasePuro).ElfOriented)
                     Select Case NFV
                         Case 1, 2, 4, 8
                             'visualizzo lo slider, pulsanti e possibilita poteziometro

@@ -93,13 +93,13 @@ Partial Module CalibrationGridHelper
                 AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.CurrentDeviceIsEncrypted = encrypted
                 AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.CurrentDeviceIsPP = PP
 
-                ContenutoCampoAkPassata = AppState.CalibrationGlobals.Calibrations(indiceFinestra).BRISATIXCommObj.ContenutoCampoGetPassSt(_dataset)
+                ContenutoCampoAkPassata = AppState.CalibrationGlobals.Calibrations(indiceFinestra).ECTCommObj.ContenutoCampoGetPassSt(_dataset)
                 AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.ContenutoCampoPerAperturaMappa = ContenutoCampoAkPassata
 
-                AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.ElfOriented = AppState.CalibrationGlobals.Calibrations(indiceFinestra).BRISATIXCommObj.DevIDVAR(Parola_per_classe_Utility_passata_a_componente).ElfOriented
+                AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.ElfOriented = AppState.CalibrationGlobals.Calibrations(indiceFinestra).ECTCommObj.DevIDVAR(Parola_per_classe_Utility_passata_a_componente).ElfOriented
 
-                ContenutoCampo1Passata = AppState.CalibrationGlobals.Calibrations(indiceFinestra).BRISATIXCommObj.ContenutoCampoCsiFromOpenedDatabase(_dataset)
-                prima_add_in_simboli = AppState.CalibrationGlobals.Calibrations(indiceFinestra).BRISATIXCommObj.SCO_get_indirizzo_inizio_tab_statica(AppState2.CalibrationEditorModule.IsOnline, Parola_per_classe_Utility_passata_a_componente, False, True)
+                ContenutoCampo1Passata = AppState.CalibrationGlobals.Calibrations(indiceFinestra).ECTCommObj.ContenutoCampoCsiFromOpenedDatabase(_dataset)
+                prima_add_in_simboli = AppState.CalibrationGlobals.Calibrations(indiceFinestra).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(AppState2.CalibrationEditorModule.IsOnline, Parola_per_classe_Utility_passata_a_componente, False, True)
 
                 ' Records which device the static-table start was last looked up for.
                 AppState.CalibrationGlobals.Calibrations(indiceFinestra).device_selezionato_fullpathname_durante_ultima_ricerca_inizio_tabella_statica = AppState.CalibrationGlobals.Calibrations(indiceFinestra).Device_selezionato_fullPathDeviceName
@@ -108,7 +108,7 @@ Partial Module CalibrationGridHelper
                 ' communication message.
                 If Not prima_add_in_simboli.IsOK Then
                     CalibrationUi.CalibrationStateReset.ResetCalibrationMenu(AppState.CalibrationGlobals.CalibrationMenus(indiceFinestra))
-                    AppState.CalibrationGlobals.Calibrations(indiceFinestra).BRISATIXCommObj.MessaggioProblemaComunicazione(Parola_per_classe_Utility_passata_a_componente, CalibrationEditor.ApplicationModule.CalibrationDataSet, AppState.CalibrationGlobals.LanguageId, "", False)
+                    AppState.CalibrationGlobals.Calibrations(indiceFinestra).ECTCommObj.MessaggioProblemaComunicazione(Parola_per_classe_Utility_passata_a_componente, CalibrationEditor.ApplicationModule.CalibrationDataSet, AppState.CalibrationGlobals.LanguageId, "", False)
                     _dataset.Dispose()
                     CalibrationFiles.CalibrationLoader.ResetCalibrationView(indiceFinestra)
                     Exit Sub
@@ -145,14 +145,14 @@ Partial Module CalibrationGridHelper
                 End If
                 ' The start of the first calibration is the base for working out where the
                 ' protection flags sit, whichever table is selected.
-                AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.IndirizzoAssolutoInizioTab1 = AppState.CalibrationGlobals.Calibrations(indiceFinestra).BRISATIXCommObj.Get_XA_AMMStartAddress(AppState2.CalibrationEditorModule.IsOnline, Parola_per_classe_Utility_passata_a_componente, InsiemeCalibrazioni(0), "XA_AMMStartAddress")
+                AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.IndirizzoAssolutoInizioTab1 = AppState.CalibrationGlobals.Calibrations(indiceFinestra).ECTCommObj.Get_XA_AMMStartAddress(AppState2.CalibrationEditorModule.IsOnline, Parola_per_classe_Utility_passata_a_componente, InsiemeCalibrazioni(0), "XA_AMMStartAddress")
 
                 ' Without the start address of the first calibration, the load stops with the
                 ' detailed first-address message.
                 If Not AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.IndirizzoAssolutoInizioTab1.IsOK Then
                     CalibrationUi.CalibrationStateReset.ResetCalibrationMenu(AppState.CalibrationGlobals.CalibrationMenus(indiceFinestra))
                     _dataset.Dispose()
-                    AppState.CalibrationGlobals.Calibrations(indiceFinestra).BRISATIXCommObj.MessaggioProblemaComunicazione(Parola_per_classe_Utility_passata_a_componente, CalibrationEditor.ApplicationModule.CalibrationDataSet, AppState.CalibrationGlobals.LanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(CalibrationEditor.ApplicationModule.CalibrationDataSet, "CommunicationErrorMessages", "DETAILED_ERROR_FirstCalibration_Address", AppState.CalibrationGlobals.LanguageCode, Nothing), False)
+                    AppState.CalibrationGlobals.Calibrations(indiceFinestra).ECTCommObj.MessaggioProblemaComunicazione(Parola_per_classe_Utility_passata_a_componente, CalibrationEditor.ApplicationModule.CalibrationDataSet, AppState.CalibrationGlobals.LanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(CalibrationEditor.ApplicationModule.CalibrationDataSet, "CommunicationErrorMessages", "DETAILED_ERROR_FirstCalibration_Address", AppState.CalibrationGlobals.LanguageCode, Nothing), False)
                     CalibrationFiles.CalibrationLoader.ResetCalibrationView(indiceFinestra)
                     Exit Sub
                 End If
@@ -175,12 +175,12 @@ Partial Module CalibrationGridHelper
                 End If
 
                 ' ind is 1-based, and the arrays are 0-based.
-                AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata = AppState.CalibrationGlobals.Calibrations(indiceFinestra).BRISATIXCommObj.Get_XA_AMMStartAddress(AppState2.CalibrationEditorModule.IsOnline, Parola_per_classe_Utility_passata_a_componente, InsiemeEditabili(ind - 1), "XA_AMMStartAddress")
+                AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata = AppState.CalibrationGlobals.Calibrations(indiceFinestra).ECTCommObj.Get_XA_AMMStartAddress(AppState2.CalibrationEditorModule.IsOnline, Parola_per_classe_Utility_passata_a_componente, InsiemeEditabili(ind - 1), "XA_AMMStartAddress")
 
                 If Not AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.IsOK Then
                     CalibrationUi.CalibrationStateReset.ResetCalibrationMenu(AppState.CalibrationGlobals.CalibrationMenus(indiceFinestra))
                     _dataset.Dispose()
-                    AppState.CalibrationGlobals.Calibrations(indiceFinestra).BRISATIXCommObj.MessaggioProblemaComunicazione(Parola_per_classe_Utility_passata_a_componente, CalibrationEditor.ApplicationModule.CalibrationDataSet, AppState.CalibrationGlobals.LanguageId, "", False)
+                    AppState.CalibrationGlobals.Calibrations(indiceFinestra).ECTCommObj.MessaggioProblemaComunicazione(Parola_per_classe_Utility_passata_a_componente, CalibrationEditor.ApplicationModule.CalibrationDataSet, AppState.CalibrationGlobals.LanguageId, "", False)
                     CalibrationFiles.CalibrationLoader.ResetCalibrationView(indiceFinestra)
                     Exit Sub
                 End If
@@ -206,7 +206,7 @@ Partial Module CalibrationGridHelper
 
                 ' NumBytes receives the table length from its start, stop and size fields. On
                 ' failure, message 175 is shown and the load aborts.
-                lunghezza_ok = AppState.CalibrationGlobals.Calibrations(indiceFinestra).BRISATIXCommObj.GetLunghezzaTabella(AppState2.CalibrationEditorModule.IsOnline, InsiemeEditabili(ind - 1), _
+                lunghezza_ok = AppState.CalibrationGlobals.Calibrations(indiceFinestra).ECTCommObj.GetLunghezzaTabella(AppState2.CalibrationEditorModule.IsOnline, InsiemeEditabili(ind - 1), _
                                                                                 Parola_per_classe_Utility_passata_a_componente, "XA_AMMStartAddress", "XA_AMMStopAddress", _
                                                                                  "XAV_SizeValue", NumBytes)
 
@@ -236,7 +236,7 @@ Partial Module CalibrationGridHelper
                 ' poi la scrivo e da LAN non posso più accedere.
 
 
-                AppState.CalibrationGlobals.Calibrations(indiceFinestra).Parola_richiesta = AppState.CalibrationGlobals.Calibrations(indiceFinestra).BRISATIXCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(InsiemeEditabili(ind - 1), _
+                AppState.CalibrationGlobals.Calibrations(indiceFinestra).Parola_richiesta = AppState.CalibrationGlobals.Calibrations(indiceFinestra).ECTCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(InsiemeEditabili(ind - 1), _
                              Parola_per_classe_Utility_passata_a_componente, CalneZa.EvneZa.ContenutoCampoStpp(ContenutoCampo1Passata), ContenutoCampoAkPassata <> "", _
                              AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.IndirizzoAssolutoWwTab1)
 
@@ -274,12 +274,12 @@ Partial Module CalibrationGridHelper
                 If AppState.CalibrationGlobals.Calibrations(indiceFinestra).Parola_richiesta Then
 
                     bitmask = False
-                    If CalibrationEditor.ApplicationModule.CalibrationEditor.Check_Parola_Tabelle(CType(AppForms.AppRoot.MainForms.MainWindow, Form).Text, True, AppState.CalibrationGlobals.Calibrations(indiceFinestra).BRISATIXCommObj, _
+                    If CalibrationEditor.ApplicationModule.CalibrationEditor.Check_Parola_Tabelle(CType(AppForms.AppRoot.MainForms.MainWindow, Form).Text, True, AppState.CalibrationGlobals.Calibrations(indiceFinestra).ECTCommObj, _
                                        Parola_per_classe_Utility_passata_a_componente, AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.IndirizzoAssolutoWwTabSelezionata.ReadOnlyAddressValue, CShort(IndiceCalibrazione), CalibrationEditor.ApplicationModule.CalibrationDataSet, AppState.CalibrationGlobals.LanguageCode, False, annulla_caricamento, bitmask) Then
                         ' A passed check lets the block below run, and it opens the map with the
                         ' key field read from the description.
                         IndirizzoAssoluto = True
-                        AppState.CalibrationGlobals.Calibrations(indiceFinestra).BRISATIXCommObj.ApriMappa(Parola_per_classe_Utility_passata_a_componente, ContenutoCampoAkPassata, IndiceCalibrazione, AppState2.CalibrationEditorModule.IsOnline)
+                        AppState.CalibrationGlobals.Calibrations(indiceFinestra).ECTCommObj.ApriMappa(Parola_per_classe_Utility_passata_a_componente, ContenutoCampoAkPassata, IndiceCalibrazione, AppState2.CalibrationEditorModule.IsOnline)
                         ' bitmask set by the check means the password for this table changed, and
                         ' that is reported for calibration 1 and this table.
                         If bitmask Then
@@ -341,7 +341,7 @@ Partial Module CalibrationGridHelper
                     'lo swname e' o vuoto (ind=0 [caso PC] oppure non deve essere letto dal device (ind=0 [caso dispositivo locale]
                     If lunghezza_swname > 0 Then
                         ' A failed name read shows message 176 and aborts.
-                        If Not AppState.CalibrationGlobals.Calibrations(indiceFinestra).BRISATIXCommObj.SCO_ReadSWNAmeString(AppState2.CalibrationEditorModule.IsOnline, Parola_per_classe_Utility_passata_a_componente, IndirizzoAssolutoUa.ReadOnlyAddressValue, lunghezza_swname, indicelocale) Then
+                        If Not AppState.CalibrationGlobals.Calibrations(indiceFinestra).ECTCommObj.SCO_ReadSWNAmeString(AppState2.CalibrationEditorModule.IsOnline, Parola_per_classe_Utility_passata_a_componente, IndirizzoAssolutoUa.ReadOnlyAddressValue, lunghezza_swname, indicelocale) Then
                             CalibrationUi.CalibrationStateReset.ResetCalibrationMenu(AppState.CalibrationGlobals.CalibrationMenus(indiceFinestra))
                             Dim stringarray(-1) As String
                             resp = MessageDisplay.MessageService.ShowMessage(AppForms.AppRoot.MainForms.MainWindow, CalibrationEditor.ApplicationModule.SettingsDataSet, CalibrationEditor.ApplicationModule.CalibrationDataSet, _
@@ -365,7 +365,7 @@ Partial Module CalibrationGridHelper
                     AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.Devicename = Parola_per_classe_Utility_passata_a_componente
                     AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.CurrentDeviceIsEncrypted = encrypted
                     AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.ContenutoCampoPerAperturaMappa = ContenutoCampoAkPassata
-                    AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.ElfOriented = AppState.CalibrationGlobals.Calibrations(indiceFinestra).BRISATIXCommObj.DevIDVAR(Parola_per_classe_Utility_passata_a_componente).ElfOriented
+                    AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.ElfOriented = AppState.CalibrationGlobals.Calibrations(indiceFinestra).ECTCommObj.DevIDVAR(Parola_per_classe_Utility_passata_a_componente).ElfOriented
                     If AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue >= 0 Then
                     Else
                         AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.Initialize()

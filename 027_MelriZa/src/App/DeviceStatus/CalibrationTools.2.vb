@@ -795,7 +795,7 @@ Partial Module CalibrationTools
                                                     If AppState.FormStates(winIndex).setCurrentDtb(AppContext.AppContext.Session, AppContext.AppContext.ReadOnlyMode, selectedDevicePath, AppContext.AppContext.DeviceCatalog) Then
                                                         Dim selectedLocked As Boolean
                                                         selectedLocked = False
-                                                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).BRISATIXCommObj, ClientUtilityModule.DeviceKeyList, AppState.IsGridVisible, selectedLocked, True, True, AppState.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppState.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, selectedDevicePath, deviceBaseName)
+                                                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, AppState.IsGridVisible, selectedLocked, True, True, AppState.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppState.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, selectedDevicePath, deviceBaseName)
                                                     End If
 
                                                 Else
@@ -833,7 +833,7 @@ Partial Module CalibrationTools
                                         If AppState.FormStates(winIndex).setCurrentDtb(AppContext.AppContext.Session, AppContext.AppContext.ReadOnlyMode, ctrl.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
                                             Dim newLocked As Boolean
                                             newLocked = False
-                                            DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).BRISATIXCommObj, ClientUtilityModule.DeviceKeyList, AppState.IsGridVisible, newLocked, True, True, AppState.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppState.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, ctrl.DbMisCompleto_get(), deviceBaseName)
+                                            DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, AppState.IsGridVisible, newLocked, True, True, AppState.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppState.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, ctrl.DbMisCompleto_get(), deviceBaseName)
                                             firstDeviceBase = deviceBaseName
 
                                         End If
@@ -851,7 +851,7 @@ Partial Module CalibrationTools
 
                                                 deviceBaseName = ctrl.DbMisBasePuro_get()
 
-                                                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).BRISATIXCommObj, ClientUtilityModule.DeviceKeyList, AppState.IsGridVisible, currentLocked, True, True, AppState.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppState.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, ctrl.DbMisCompleto_get(), deviceBaseName)
+                                                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, AppState.IsGridVisible, currentLocked, True, True, AppState.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppState.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, ctrl.DbMisCompleto_get(), deviceBaseName)
                                                 firstDeviceBase = deviceBaseName
                                             End If
                                             lastDevicePath = UCase(ctrl.DbMisCompleto_get())
@@ -1434,7 +1434,7 @@ Partial Module CalibrationTools
 
                                 Dim addressText As String
                                 addressText = ExtractParenthesizedText(ctrl.CustomTitle).Trim
-                                If AppContext.AppContext.CommChannels(0).BRISATIXCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
+                                If AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
                                     If ctrl.CustomTitle.ToUpper.StartsWith("0X") And (ctrl.tipo = 11 Or ctrl.tipo = 13) Then
                                         If addressText = "" Then
                                             ctrl.VarAddressAndSize.VarSource.Type = BRISATIXConst.AddressType.AbsoluteFromELF
@@ -1786,7 +1786,7 @@ Partial Module CalibrationTools
                                 ' ELF-oriented devices, and by the static table index as text
                                 ' otherwise.
                                 Dim variableName As String = ""
-                                If AppContext.AppContext.CommChannels(0).BRISATIXCommObj.DevIDVAR(cachedCtrl.DbMisBasePuro_get()).ElfOriented Then
+                                If AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(cachedCtrl.DbMisBasePuro_get()).ElfOriented Then
                                     variableName = cachedCtrl.VarAddressAndSize.VarSource.FactoryName
                                 Else
                                     variableName = Trim(CStr(cachedCtrl.VarAddressAndSize.VarSource.StaticTableIndex))
