@@ -1,13 +1,13 @@
-Namespace Global.DorroLio
 #Region "Imports"
 
 Imports System.Drawing
 Imports System.IO
 Imports System.Windows.Forms
-Imports GallaNor
+Imports CalneZa
 Imports RemoteDeviceManagementInterface
 
 #End Region
+Namespace Global.DorroLio
 
 #Region ""
 

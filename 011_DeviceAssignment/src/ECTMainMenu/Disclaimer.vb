@@ -1,4 +1,4 @@
-Imports GallaNor.RegistryUtilityModule
+Imports CalneZa.RegistryUtilityModule
 
 ''' <summary>
 ''' Shown at the start until it is accepted for the installed version: agreeing stores

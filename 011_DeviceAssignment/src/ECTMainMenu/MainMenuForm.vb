@@ -154,7 +154,7 @@ Public Class MainMenuForm
     End Sub
 
     Private Sub Language_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Language_0_t.Click, Language_1_T.Click
-        GallaNor.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Default Language", If(sender Is Language_0_t, 0, 1))
+        CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Default Language", If(sender Is Language_0_t, 0, 1))
         ToolLauncher.LoadLanguageSetting()
         MainMenuStartup.ApplyMenuTexts()
     End Sub

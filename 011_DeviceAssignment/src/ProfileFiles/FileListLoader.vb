@@ -31,7 +31,7 @@ Module FileListLoader
     ''' files that name them.
     ''' </summary>
     Public Sub LoadFileLists(ByVal profileName As String, ByVal deviceFiles As List(Of String), ByVal otherFiles As List(Of String))
-        Dim profileDir As String = GallaNor.EvneZa.GET_Directory_Data_ECT("") & "\USER\" & profileName & ".USR"
+        Dim profileDir As String = CalneZa.EvneZa.GET_Directory_Data_ECT("") & "\USER\" & profileName & ".USR"
         If Not Directory.Exists(profileDir) Then Exit Sub
         For Each fileName As String In Directory.GetFiles(profileDir, "*", SearchOption.AllDirectories)
             Dim extension As String = Path.GetExtension(fileName).ToUpper
@@ -55,7 +55,7 @@ Module FileListLoader
                     Next
                     If usesDevices Then otherFiles.Add(fileName)
                 Catch ex As Exception
-                    GallaNor.CommonModuleAC.SuperDebugPrint("catch: " & ex.Message)
+                    CalneZa.CommonModuleAC.SuperDebugPrint("catch: " & ex.Message)
                 End Try
             End If
         Next

@@ -1,4 +1,4 @@
-Imports GallaNor
+Imports CalneZa
 Imports EctMain
 
 Namespace Resources2

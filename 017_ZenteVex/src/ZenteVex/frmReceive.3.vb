@@ -19,11 +19,11 @@ Partial Public Class frmReceive
         Dim EnableCommunicationError As Boolean
         Dim EnableTelaiErrore As Boolean
         Dim LunghezzaTabella As Integer
-        Dim MyAddressBlockStart As New GallaNor.AddressS
+        Dim MyAddressBlockStart As New CalneZa.AddressS
         Dim MyrelativeOffset As Long
-        Dim MyAddressBlockStartIniziale As New GallaNor.AddressS
-        Dim MyAddressFirstCalibration As New GallaNor.AddressS
-        Dim MyaddressEnd As New GallaNor.AddressS
+        Dim MyAddressBlockStartIniziale As New CalneZa.AddressS
+        Dim MyAddressFirstCalibration As New CalneZa.AddressS
+        Dim MyaddressEnd As New CalneZa.AddressS
         Dim NomeFileCalibrazione As String = ""
         Dim ComSelezionata As String = ""
         Dim MyMapType As UInt64
@@ -88,13 +88,13 @@ Partial Public Class frmReceive
 
             DeviceSelection.DevicePropertyLoader.LoadDeviceProperties(MyadoDeviceDs, EnableTelaiErrore, MyRomFilePath, ComSelezionata)
 
-            CodiceDecimale = StartupModule.ComTab(0).BRISATIXCommObj.ContenutoCampoGetPassSt(MyadoDeviceDs)
+            CodiceDecimale = StartupModule.ComTab(0).ECTCommObj.ContenutoCampoGetPassSt(MyadoDeviceDs)
 
             'mantis 1718
-            Dim CpVersion As Short = StartupModule.ComTab(0).BRISATIXCommObj.DevIDVAR(ComSelezionata).CpVersion 'CpVersion
+            Dim CpVersion As Short = StartupModule.ComTab(0).ECTCommObj.DevIDVAR(ComSelezionata).CpVersion 'CpVersion
 
             Dim MyString As String
-            MyString = StartupModule.ComTab(0).BRISATIXCommObj.ContenutoCampoCsiFromOpenedDatabase(MyadoDeviceDs)
+            MyString = StartupModule.ComTab(0).ECTCommObj.ContenutoCampoCsiFromOpenedDatabase(MyadoDeviceDs)
             Dim MyDtMemoryMap As DataTable = MyadoDeviceDs.Tables("MemoryMap")
             Dim MycalibrRowArray() As DataRow = MyadoDeviceDs.Tables("MemoryMap").Select("CalibrationType=" & Str(DeviceGridHelper.LastByteValue), "Counter ASC")
             Dim ThrowAwayRowsArrayDeviceNew_D As DataRow() = {}
@@ -115,9 +115,9 @@ Partial Public Class frmReceive
             'mantis 2857
             _pathText = DeviceGridHelper.GetFileExtensionByType(MyadoDeviceDs, DeviceGridHelper.LastByteValue)
 
-            If StartupModule.ComTab(0).BRISATIXCommObj.SCO_get_indirizzo_inizio_tab_statica(JalriRia.MainFormController._isDeviceMode, ComSelezionata, False, True).IsOK = False Then
+            If StartupModule.ComTab(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(JalriRia.MainFormController._isDeviceMode, ComSelezionata, False, True).IsOK = False Then
                 'errore nella selezionata della tabella standard
-                StartupModule.ComTab(0).BRISATIXCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, "", False)
+                StartupModule.ComTab(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, "", False)
                 MyadoDeviceDs.Dispose()
                 Exit Sub
 
@@ -126,16 +126,16 @@ Partial Public Class frmReceive
             If MyDtMemoryMap.Columns.Contains("XA_AMMStartAddress") = True Then
                 ' The first calibration row by Counter gives the initial block start. The
                 ' readable-calibration branch below uses it to derive the end address.
-                MyAddressBlockStartIniziale = StartupModule.ComTab(0).BRISATIXCommObj.Get_XA_AMMStartAddress(JalriRia.MainFormController._isDeviceMode, ComSelezionata, MycalibrRowArray(0), "XA_AMMStartAddress")
+                MyAddressBlockStartIniziale = StartupModule.ComTab(0).ECTCommObj.Get_XA_AMMStartAddress(JalriRia.MainFormController._isDeviceMode, ComSelezionata, MycalibrRowArray(0), "XA_AMMStartAddress")
                 If MyAddressBlockStartIniziale.IsOK = False Then
                     'errore nella selezionata della tabella standard
-                    StartupModule.ComTab(0).BRISATIXCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, GallaNor.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_FirstCalibration_Address", StartupModule.LanguageCode, Nothing), False)
+                    StartupModule.ComTab(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_FirstCalibration_Address", StartupModule.LanguageCode, Nothing), False)
                     MyadoDeviceDs.Dispose()
                     Exit Sub
                 End If
             End If
 
-            ReadableCalibration = StartupModule.ComTab(0).BRISATIXCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(MycalibrRowArray(0), ComSelezionata, GallaNor.EvneZa.ContenutoCampoStpp(MyString), CodiceDecimale <> "", MyAddressFirstCalibration)
+            ReadableCalibration = StartupModule.ComTab(0).ECTCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(MycalibrRowArray(0), ComSelezionata, CalneZa.EvneZa.ContenutoCampoStpp(MyString), CodiceDecimale <> "", MyAddressFirstCalibration)
 
 
             Dim blnBinaryFormatEnable As Boolean = False
@@ -148,18 +148,18 @@ Partial Public Class frmReceive
             End If
 
             If MyDtMemoryMap.Columns.Contains("XA_AMMStartAddress") = True Then
-                MyAddressBlockStart = StartupModule.ComTab(0).BRISATIXCommObj.Get_XA_AMMStartAddress(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), "XA_AMMStartAddress")
+                MyAddressBlockStart = StartupModule.ComTab(0).ECTCommObj.Get_XA_AMMStartAddress(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), "XA_AMMStartAddress")
                 If MyAddressBlockStart.IsOK = False Then
                     'errore nella selezionata della tabella standard
-                    StartupModule.ComTab(0).BRISATIXCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, "", False)
+                    StartupModule.ComTab(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, "", False)
                     MyadoDeviceDs.Dispose()
                     Exit Sub
                 End If
             End If
 
-            If StartupModule.ComTab(0).BRISATIXCommObj.GetLunghezzaTabella(JalriRia.MainFormController._isDeviceMode, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), ComSelezionata, "XA_AMMStartAddress", "XA_AMMStopAddress", "XAV_SizeValue", LunghezzaTabella) = False Then
+            If StartupModule.ComTab(0).ECTCommObj.GetLunghezzaTabella(JalriRia.MainFormController._isDeviceMode, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), ComSelezionata, "XA_AMMStartAddress", "XA_AMMStopAddress", "XAV_SizeValue", LunghezzaTabella) = False Then
                 'errore ricavo lunghezza
-                StartupModule.ComTab(0).BRISATIXCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, GallaNor.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_CalibrationSize", StartupModule.LanguageCode, Nothing), False)
+                StartupModule.ComTab(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_CalibrationSize", StartupModule.LanguageCode, Nothing), False)
                 MyadoDeviceDs.Dispose()
                 Exit Sub
             End If
@@ -169,7 +169,7 @@ Partial Public Class frmReceive
                 ' allocation is reported with message 89 carrying the length.
                 ReDim MyArrayTableForReceive(LunghezzaTabella)
             Catch ex As Exception
-                GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                 Call ControlHelper.MessageBoxHelper.MyHandleError1000(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.ErrorsDatabase, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 89, {Trim(Str(LunghezzaTabella))})
                 MyadoDeviceDs.Dispose()
                 Exit Sub
@@ -189,7 +189,7 @@ Partial Public Class frmReceive
             If ReadableCalibration = True Then
                 'errore ricavo hiLwAddress parola di ascii dell'inizio della calibrazione
                 If MyAddressFirstCalibration.IsOK = False Then
-                    StartupModule.ComTab(0).BRISATIXCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, GallaNor.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_FirstCalibration_Address", StartupModule.LanguageCode, Nothing), False)
+                    StartupModule.ComTab(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_FirstCalibration_Address", StartupModule.LanguageCode, Nothing), False)
                     MyadoDeviceDs.Dispose()
                     Exit Sub
                 End If
@@ -223,9 +223,9 @@ Partial Public Class frmReceive
                 If ReadableCalibrationDownload Then
                     ' The map must be opened before a readable calibration can be read. A failure
                     ' aborts with the ReadableCalibration message.
-                    If StartupModule.ComTab(0).BRISATIXCommObj.ApriMappa(ComSelezionata, CodiceDecimale, IndiceEffettivo, JalriRia.MainFormController._isDeviceMode) = False Then
+                    If StartupModule.ComTab(0).ECTCommObj.ApriMappa(ComSelezionata, CodiceDecimale, IndiceEffettivo, JalriRia.MainFormController._isDeviceMode) = False Then
                         'errore nel cambio di mappa cma22
-                        StartupModule.ComTab(0).BRISATIXCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, GallaNor.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_ReadableCalibration", StartupModule.LanguageCode, Nothing), False)
+                        StartupModule.ComTab(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_ReadableCalibration", StartupModule.LanguageCode, Nothing), False)
                         MyadoDeviceDs.Dispose()
                         Exit Sub
                     End If
@@ -263,11 +263,11 @@ Partial Public Class frmReceive
                         MyPathFileMD5 = StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, Global.ApplicationContext.ConfigLocations.WorkingDir, "MD5ReferenceFile", "Directory", False)
 
                         ' Cancelling the dialog shows message 186.
-                        If GallaNor.DialogModule.ApriFile(AppForms.AppContext.MainFormContainer.frmMDI, FilesMD5, MessageTexts.DialogTexts.GetText("OPEN_COMPAREMD5_TITLE", "STANDARD_OPEN"), "", "MD5", MyPathFileMD5, "", False) Then
+                        If CalneZa.DialogModule.ApriFile(AppForms.AppContext.MainFormContainer.frmMDI, FilesMD5, MessageTexts.DialogTexts.GetText("OPEN_COMPAREMD5_TITLE", "STANDARD_OPEN"), "", "MD5", MyPathFileMD5, "", False) Then
 
                             Dim MyFileName As String = ""
                             Dim MyExt As String = ""
-                            GallaNor.FileModule.dividi_nome_file(FilesMD5(0), MyPathFileMD5, MyFileName, MyExt)
+                            CalneZa.FileModule.dividi_nome_file(FilesMD5(0), MyPathFileMD5, MyFileName, MyExt)
                             ' MyPathFileMD5 is stored as the MD5 reference directory for the next
                             ' dialog.
                             StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, Global.ApplicationContext.ConfigLocations.WorkingDir, "MD5ReferenceFile", "Directory", MyPathFileMD5, False, False)
@@ -290,8 +290,8 @@ Partial Public Class frmReceive
                             VerificaIlDescrittoreSelezionatoECU(MyadoDeviceDs, ComSelezionata, DeviceGridHelper.LastByteValue, MyIndiceTabella, MyaddressEnd, Trim(Me.DescriptorsList.Items(MyIndexDescrittore).ToString))
                         End If 'If MyIndexDescrittore >= 0 Then
 
-                        Dim MyDescrittore As New GallaNor.OggettoDescrittoreClass
-                        Dim MyCheckSumDescrittore As New GallaNor.OggettoDescrittoreClass
+                        Dim MyDescrittore As New CalneZa.OggettoDescrittoreClass
+                        Dim MyCheckSumDescrittore As New CalneZa.OggettoDescrittoreClass
                         ' The default is 1024 when no descriptor is chosen. With a descriptor it
                         ' becomes the descriptor length. The value goes to the file-name dialog
                         ' and must be above 0 for the header update.
@@ -315,7 +315,7 @@ Partial Public Class frmReceive
                             Dim NomeSoftware As String = ""
                             Dim VersioneSoftware As String = ""
                             Dim DataSoftware As String = ""
-                            GallaNor.BriraLix.IsolaPartiNomeTabella(MyIniName, NomeSoftware, VersioneSoftware, DataSoftware)
+                            CalneZa.BriraLix.IsolaPartiNomeTabella(MyIniName, NomeSoftware, VersioneSoftware, DataSoftware)
                             MyIniName = NomeSoftware
                         Else
                             MyIniName = ""
@@ -340,7 +340,7 @@ Partial Public Class frmReceive
                             ' .S28 gives 1 and .S37 gives 2, matching 16-, 24- and 32-bit
                             ' addresses. Any other extension leaves -1, so this block is skipped
                             ' and TipoRecordS stays 0.
-                            Dim MyEXTTable As String = UCase("." & GallaNor.FileModule.GetExtension(NomeFileCalibrazione))
+                            Dim MyEXTTable As String = UCase("." & CalneZa.FileModule.GetExtension(NomeFileCalibrazione))
                             Select Case MyEXTTable
                                 Case ".S19"  'mantis 2071
                                     lngLunghezzaEffettivaCalibrazione = 0
@@ -373,7 +373,7 @@ Partial Public Class frmReceive
                                     If StartupModule.NameAndDateChangeConfirmationEnabled = 1 Then
                                         ' No is the default button, so the header is left
                                         ' unchanged unless the user confirms.
-                                        AggiornaIntestazione = ControlHelper.MessageBoxHelper.MyHandleError1000(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.ErrorsDatabase, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.LanguageCode, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 91, {vbCrLf & GallaNor.FileModule.GetFileWithoutExt(NomeFileCalibrazione)}) = MsgBoxResult.Yes
+                                        AggiornaIntestazione = ControlHelper.MessageBoxHelper.MyHandleError1000(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.ErrorsDatabase, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.LanguageCode, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 91, {vbCrLf & CalneZa.FileModule.GetFileWithoutExt(NomeFileCalibrazione)}) = MsgBoxResult.Yes
                                     End If
                                     If AggiornaIntestazione Then
                                         Dim TMP_MacAddress As String = ""
@@ -381,7 +381,7 @@ Partial Public Class frmReceive
                                         Dim TMP_InitMappa As String = ""
                                         ' The header is rewritten in the buffer with the file name
                                         ' without its extension, before the first save.
-                                        Call GallaNor.BRISATIXCalibrationMethods.AggiornaIntestazioneBufferTabella(GallaNor.FileModule.GetFileWithoutExt(NomeFileCalibrazione), MyDescrittore.lunghezza_in_bytes.QByte, MyDescrittore.byte_inizio.QByte, Buffer, TMP_MacAddress, TMP_CambioMappa, TMP_InitMappa)
+                                        Call CalneZa.ECTCalibrationMethods.AggiornaIntestazioneBufferTabella(CalneZa.FileModule.GetFileWithoutExt(NomeFileCalibrazione), MyDescrittore.lunghezza_in_bytes.QByte, MyDescrittore.byte_inizio.QByte, Buffer, TMP_MacAddress, TMP_CambioMappa, TMP_InitMappa)
                                     End If
                                 Else
                                     AggiornaIntestazione = False
@@ -440,10 +440,10 @@ Partial Public Class frmReceive
                                     ' Both Yes and Ok proceed.
                                     If intRisposta = MsgBoxResult.Yes Or intRisposta = MsgBoxResult.Ok Then
                                         NomeCampo = "XAV_OffsetTypeMapValue"
-                                        StartupModule.ComTab(0).BRISATIXCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, MyaddressOffsetMap)
-                                        Dim MyAddressLearn As GallaNor.AddressS
+                                        StartupModule.ComTab(0).ECTCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, MyaddressOffsetMap)
+                                        Dim MyAddressLearn As CalneZa.AddressS
                                         Dim MyValoreLetto As UInt64 = MyMapType
-                                        StartupModule.ComTab(0).BRISATIXCommObj.SCO_ReadDataCAN(JalriRia.MainFormController._isDeviceMode, ComSelezionata, MyaddressOffsetMap, 1, ReadDataLength, MyValoreLetto, BufferRicevuto)
+                                        StartupModule.ComTab(0).ECTCommObj.SCO_ReadDataCAN(JalriRia.MainFormController._isDeviceMode, ComSelezionata, MyaddressOffsetMap, 1, ReadDataLength, MyValoreLetto, BufferRicevuto)
                                         'mantis 2740
                                         numberOfBrkT = 1 'default value in non class 2 devices
                                         ' Map type 2 uses a single 3D table. Its address goes into
@@ -451,7 +451,7 @@ Partial Public Class frmReceive
                                         ' is read from the row when the column exists.
                                         If MyMapType = 2 Then
                                             NomeCampo = "XAV_OffsetTInjMap3DValue"
-                                            If StartupModule.ComTab(0).BRISATIXCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, MyaddressTinj3D) Then
+                                            If StartupModule.ComTab(0).ECTCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, MyaddressTinj3D) Then
                                                 TinjMapValues = New Integer(0) {}
                                                 TinjMapValues(0) = 1
                                                 KnockNLMapValues = New Integer(0) {}
@@ -484,8 +484,8 @@ Partial Public Class frmReceive
                                             'errore e assumo i bit
                                             KnockLearningOffetChiamataSWNZ = 1
                                         End If
-                                        MyAddressLearn = New GallaNor.AddressS
-                                        StartupModule.ComTab(0).BRISATIXCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), "XA_LearnStartAddress", LearnStartAddress)
+                                        MyAddressLearn = New CalneZa.AddressS
+                                        StartupModule.ComTab(0).ECTCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), "XA_LearnStartAddress", LearnStartAddress)
                                         MyAddressLearn.SetAddress(LearnStartAddress)
                                         EFFETTUARE_CORREZIONI_DI_LEARN(NomeFileCalibrazione, blnBinaryFormatEnable, TipoRecordS + 2, ComSelezionata, MyRomFilePath, Trim(Me.DescriptorsList.Items(MyIndexDescrittore).ToString), MyAddressBlockStart.ReadOnlyAddressValue, MyAddressLearn.ReadOnlyAddressValue, CInt(Val(ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1)("OffsetTInjLim"))), CInt(Val(ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1)("OffsetTInjLearn"))), CInt(Val(ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1)("NumBrkX"))), CInt(Val(ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1)("NumBrkY"))), numberOfBrkT, TinjMapValues, KnockNLMapValues, CpVersion, KnockLearningOffetChiamataSWBITS, KnockLearningOffetChiamataSWNZ, AggiornaIntestazione, Buffer)
                                     End If
@@ -512,8 +512,8 @@ Partial Public Class frmReceive
                                             Dim xdnMemoryAddSWDataset As String = ""
                                             Dim MyBoostAddress As UInt64
 
-                                            StartupModule.ComTab(0).BRISATIXCommObj.GetOffLineAddressFromDbAndField(StartupModule.ComTab(0).BRISATIXCommObj.DevIDVAR(ComSelezionata).ElfOriented, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, xdnMemoryAddSWDataset, OffLineOffset, -1)
-                                            StartupModule.ComTab(0).BRISATIXCommObj.SCO_get_valore_da_posizione_tab_statica(True, ComSelezionata, xdnMemoryAddSWDataset, MyBoostAddress)
+                                            StartupModule.ComTab(0).ECTCommObj.GetOffLineAddressFromDbAndField(StartupModule.ComTab(0).ECTCommObj.DevIDVAR(ComSelezionata).ElfOriented, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, xdnMemoryAddSWDataset, OffLineOffset, -1)
+                                            StartupModule.ComTab(0).ECTCommObj.SCO_get_valore_da_posizione_tab_statica(True, ComSelezionata, xdnMemoryAddSWDataset, MyBoostAddress)
 
                                             ' The map address is the static-table value plus both
                                             ' breakpoint counts. For example, &H4000 + 8 + 6 =
@@ -521,7 +521,7 @@ Partial Public Class frmReceive
                                             MyBoostAddress = MyBoostAddress + NumBrkXBoost + NumBrkYBoost
 
                                             NomeCampo = "XAV_OffsetBoostMapValue"
-                                            StartupModule.ComTab(0).BRISATIXCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, BoostLearningOffet)
+                                            StartupModule.ComTab(0).ECTCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, BoostLearningOffet)
                                             Dim XA_StartCalib As UInt64 = MyAddressBlockStart.ReadOnlyAddressValue
                                             Dim MyDescrittoreBoost As String = ""
                                             If MyIndexDescrittore >= 0 Then MyDescrittoreBoost = Trim(Me.DescriptorsList.Items(MyIndexDescrittore).ToString)
@@ -551,7 +551,7 @@ Partial Public Class frmReceive
                                         ' When the device is not LSBMSB, the bytes are reversed
                                         ' into device order before they are written into the
                                         ' buffer.
-                                        If StartupModule.ComTab(0).BRISATIXCommObj.DevIDVAR(ComSelezionata).LSBMSB Then
+                                        If StartupModule.ComTab(0).ECTCommObj.DevIDVAR(ComSelezionata).LSBMSB Then
                                         Else
                                             Array.Reverse(MyDescrittoreCheckSum)
                                         End If
@@ -560,9 +560,9 @@ Partial Public Class frmReceive
                                         ' arrays have the same length.
                                         Dim MemoryPositionCheckSum(UBound(MyDescrittoreCheckSum)) As Byte
 
-                                        Call GallaNor.BRISATIXCalibrationMethods.LeggiCheckSumBufferTabella(Buffer, MemoryPositionCheckSum, MyCheckSumDescrittore.lunghezza_in_bytes.QByte, MyCheckSumDescrittore.byte_inizio.QByte)
+                                        Call CalneZa.ECTCalibrationMethods.LeggiCheckSumBufferTabella(Buffer, MemoryPositionCheckSum, MyCheckSumDescrittore.lunghezza_in_bytes.QByte, MyCheckSumDescrittore.byte_inizio.QByte)
 
-                                        If StartupModule.ComTab(0).BRISATIXCommObj.DevIDVAR(ComSelezionata).LSBMSB Then
+                                        If StartupModule.ComTab(0).ECTCommObj.DevIDVAR(ComSelezionata).LSBMSB Then
                                         Else
                                             Array.Reverse(MemoryPositionCheckSum)
                                         End If
@@ -577,7 +577,7 @@ Partial Public Class frmReceive
                                         ' the file exactly as it was first saved.
                                         Dim lEntrato As Boolean = NumericChekSum2 <> NumericChekSum
                                         If lEntrato Then
-                                            lEntrato = ControlHelper.MessageBoxHelper.MyHandleError1000(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.ErrorsDatabase, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.LanguageCode, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 92, {vbCrLf & GallaNor.FileModule.GetFileWithoutExt(NomeFileCalibrazione)}) = MsgBoxResult.Yes
+                                            lEntrato = ControlHelper.MessageBoxHelper.MyHandleError1000(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.ErrorsDatabase, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.LanguageCode, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 92, {vbCrLf & CalneZa.FileModule.GetFileWithoutExt(NomeFileCalibrazione)}) = MsgBoxResult.Yes
                                         End If
 
                                         If lEntrato Then
@@ -585,7 +585,7 @@ Partial Public Class frmReceive
                                             ' The corrected checksum is written into the buffer,
                                             ' and the buffer is saved again over the file saved
                                             ' earlier.
-                                            Call GallaNor.BRISATIXCalibrationMethods.AggiornaCheckSumBufferTabella(Buffer, MyDescrittoreCheckSum, MyCheckSumDescrittore.lunghezza_in_bytes.QByte, MyCheckSumDescrittore.byte_inizio.QByte)
+                                            Call CalneZa.ECTCalibrationMethods.AggiornaCheckSumBufferTabella(Buffer, MyDescrittoreCheckSum, MyCheckSumDescrittore.lunghezza_in_bytes.QByte, MyCheckSumDescrittore.byte_inizio.QByte)
 
                                             Dim MyDescrittore2 As String = ""
                                             If MyIndexDescrittore >= 0 Then MyDescrittore2 = Trim(Me.DescriptorsList.Items(MyIndexDescrittore).ToString)
