@@ -1,0 +1,156 @@
+''' <summary>
+''' Constants of the suite: grid colours, the kinds of address a variable can have, sampling
+''' modes, array states and the file dialog filters for calibration files.
+''' </summary>
+Public Module ECTConst
+
+    ' Colours of the calibration grids and of the comparison views.
+    Public ReadOnly COLORE_VALORI As Color = Color.White
+    Public ReadOnly COLORE_INTESTAZIONI As Color = Color.Gainsboro
+    Public ReadOnly COLORE_MODIFICHE_G As Color = Color.Yellow
+    Public ReadOnly COLORE_MODIFICHE_PLUS As Color = Color.LightGreen
+    Public ReadOnly COLORE_MODIFICHE_MINUS As Color = Color.LightSalmon
+    Public ReadOnly COLORE_GRUPPI_VALORI As Color = Color.Lavender
+    Public ReadOnly COLORE_GRUPPI_DIVERSI As Color = Color.Orange
+    Public ReadOnly COLORE_GRUPPI_DIVERSI_DA_REFERENCE As Color = Color.Khaki
+    Public ReadOnly COLORE_VALORI_SOLITARI As Color = Color.LightCyan
+    Public ReadOnly COLORE_VALORI_ASSENTE_ALTRO_GRUPPO As Color = Color.Silver
+    Public ReadOnly COLORE_VALORI_DIVERSI_CHIARO As Color = Color.MistyRose
+    Public ReadOnly COLORE_VALORI_DIVERSI_DA_REFERENCE As Color = Color.LightPink
+    Public ReadOnly COLORE_VALORI_DIVERSI_2_CALIBRAZIONI_AFFIANCATE As Color = Color.Salmon
+
+    ''' <summary>Default largest step of a slider, in percent of its range.</summary>
+    Public Const CONST_DEFAULT_maxchangesteppercentage As Integer = 10
+
+    ' File dialog filters that are appended to a program's own ones, hence the leading "|".
+    Public Const filtroAltreCalibrazioniBin As String = "|Binary calibration file (*.BIN)|*.BIN"
+    Public Const filtroAltreCalibrazioniSxx_Open As String = "|S-record calibration file (*.S19;*.S28;*.S37;*.SX)|*.S19;*.S28;*.S37;*.SX"
+    Public Const filtroAltreCalibrazioniSxx_Save As String = "|S-record calibration file (*.S37)|*.S37"
+    Public Const filtroAltreCalibrazioniSxx_Save1 As String = "|S-record calibration file (*.S19)|*.S19"
+    Public Const filtroCSV As String = "CSV file (*.CSV)|*.CSV"
+
+    ''' <summary>
+    ''' Where a variable's address comes from: 1 a fixed address, 2 an index in the device's
+    ''' static table, 3 a factory (ELF symbol) name. The parts name these kinds in several ways;
+    ''' each name below stands for one of them or for a kind of its own.
+    ''' </summary>
+    Public Enum AddressType
+        VOID = 0
+        ABSOLUTE_ADDRESS = 1
+        Absolute = 1
+        AbsoluteAddress = 1
+        At_Fisic_Address = 1
+        FixedIndirizzoAssoluto = 1
+        fixed_address_type = 1
+        PRG_fixedAddress = 1
+        ParolaPura = 1
+        Numeric = 1
+        address = 1
+        ADDRESS_STATIC_TABLE = 2
+        At_Static_Table = 2
+        StaticTable = 2
+        Static_Table = 2
+        StaticTableAddress = 2
+        STATIC_ADDRESS = 2
+        STATICADD = 2
+        [Static] = 2
+        StaticIndirizzoTabelleStatiche = 2
+        StaticByFile = 2
+        ECU_StaticTable_simple = 2
+        INFO_ADDRESS_STATIC = 2
+        TABADR = 2
+        ADDRESS_ELF = 3
+        ELF_ADDRESS = 3
+        ELF = 3
+        At_Factory_Name = 3
+        FACTORY = 3
+        FACTORY_NAME = 3
+        FACTORYAddress = 3
+        FactoryName = 3
+        FactoryNamed = 3
+        FloatingIndirizzoFactoryName = 3
+        INFO_ADDRESS_FACTORY = 3
+        TYPE_FACTORY = 3
+        factory_address_type = 3
+        ELF_SingleValue = 3
+        AbsoluteFromELF = 4
+        ELF_fixedAddress = 4
+        INFO_ADDRESS_DIRECT = 5
+        CONSTADD = 6
+        FileOffset = 7
+        FunctionTable = 8
+        IEC61499Function = 9
+        SourceDeviceAndFunction = 10
+        SCOAddress = 11
+        AddressMicroWareUser = 12
+        TYPE_GENERIC = 13
+        TYPE_SPECIAL_INDEXED = 14
+        Variable = 15
+        SlowEnum = 16
+        _api_Type_RealIndirect = 17
+        datasheet_address_type = 18
+        eCT_CalibrationItem = 19
+        BSEGxOFFS = 20
+        BSEGxOFFSxDEA = 21
+        DEA = 22
+        CAN = 23
+        ETH = 24
+        FLASH = 25
+        OPSTACK = 26
+    End Enum
+
+    ''' <summary>How a display control reads its channel.</summary>
+    Public Enum SamplingTypes
+        Continuous = 0
+        AllChanges = 1
+        AllEvents = 2
+        Custom = 3
+        eST_UserDefined = 3
+        eST_AdimitOnlyEngineeringRel = 4
+    End Enum
+
+    ''' <summary>The state of a calibration array while it is read and shown.</summary>
+    Public Enum ArrayStabilitylevels
+        None = 0
+        RUNNING = 1
+        STATIC_OFF = 2
+        WAIT_CALIB_ARRAY_PREF_SETTINGS = 3
+        WAIT_NUM_COL_GRIDS = 4
+        ARRAY_PARTIALLY_IN_PROGRESS = 5
+        Mostrata_Tabella_Coerente_Corrente = 6
+        Stable = 7
+        Statica = 8
+        Disordered = 9
+        Corrupted = 10
+        Array_Valid_None = 11
+        Array_Valid_Total = 12
+        minima = 13
+        media = 14
+    End Enum
+
+    ''' <summary>What a display item shows.</summary>
+    Public Enum Informations
+        INFO_VALUE = 0
+        INFO_TEXT = 1
+        INFO_LED = 2
+        INFO_GAUGE_CIRCULAR = 3
+        INFO_SLIDER = 4
+        INFO_MEMORY_ADDRESS = 5
+        INFO_MEMORY_mdV = 6
+        INFO_CALIBRATION_VALUE = 7
+        INFO_CALIBRATION_TWODCURVE = 8
+        INFO_CALIBRATION_MAPS = 9
+    End Enum
+
+    ''' <summary>Kinds of calibration element, by the code the device files give them.</summary>
+    Public Enum ObjectElementTipoElementoApplicativo
+        eTEA_520_Calibrazioni = 520
+        eTEA_530_Curve_Calibrate = 530
+        eTEA_540_Mappe_Calibrate = 540
+    End Enum
+
+    Public Enum SoftwareCategory
+        Undefined = 0
+    End Enum
+
+End Module
