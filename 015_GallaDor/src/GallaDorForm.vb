@@ -1,7 +1,7 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Public Class GallaDorForm
     Inherits System.Windows.Forms.UserControl
-    Private _recentFiles As ECTSCLibrary2.MruList
+    Private _recentFiles As CalneZa.MRU
     ''' <summary>
     ''' These constants stay fixed, while the same-named instance fields below start at 0 and must
     ''' be assigned separately.

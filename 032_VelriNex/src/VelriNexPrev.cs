@@ -459,15 +459,15 @@ namespace VelriNex
             fileInfoTable.Columns.Add(cd);
 
             DataRow dr1 = fileInfoTable.NewRow();
-            dr1["fileName"] = RemoveInvalidChars(SCLibrary2.XML.RemoveInvalidXmlChars(name));
-            dr1["description"] =  SCLibrary2.XML.RemoveInvalidXmlChars(description);
+            dr1["fileName"] = RemoveInvalidChars(ECTSCLibrary2.XML.RemoveInvalidXmlChars(name));
+            dr1["description"] =  ECTSCLibrary2.XML.RemoveInvalidXmlChars(description);
             dr1["mdfFileVersion"] = fileInfo.mdfFileVersion;
             dr1["datev"] = fileInfo.datev;
             dr1["timev"] = fileInfo.timev;
-            dr1["author"] = SCLibrary2.XML.RemoveInvalidXmlChars(fileInfo.author);
-            dr1["organization"] = SCLibrary2.XML.RemoveInvalidXmlChars(fileInfo.organization);
-            dr1["measurementObj"] = SCLibrary2.XML.RemoveInvalidXmlChars(fileInfo.measurementObj);
-            dr1["programIdentifier"] = SCLibrary2.XML.RemoveInvalidXmlChars(fileInfo.programIdentifier);
+            dr1["author"] = ECTSCLibrary2.XML.RemoveInvalidXmlChars(fileInfo.author);
+            dr1["organization"] = ECTSCLibrary2.XML.RemoveInvalidXmlChars(fileInfo.organization);
+            dr1["measurementObj"] = ECTSCLibrary2.XML.RemoveInvalidXmlChars(fileInfo.measurementObj);
+            dr1["programIdentifier"] = ECTSCLibrary2.XML.RemoveInvalidXmlChars(fileInfo.programIdentifier);
             dr1["duration"] = duration;
 
             fileInfoTable.Rows.Add(dr1);
@@ -494,7 +494,7 @@ namespace VelriNex
             {
                 DataRow drc = xmlChannelsTable.NewRow();
 
-                drc["fileName"] = RemoveInvalidChars(SCLibrary2.XML.RemoveInvalidXmlChars(yValues[i].GetFileName()));
+                drc["fileName"] = RemoveInvalidChars(ECTSCLibrary2.XML.RemoveInvalidXmlChars(yValues[i].GetFileName()));
                 drc["itemCount"] = yValues[i].GetArrayLength();
                 drc["enabled"] = yValues[i].GetEnabled();
 
@@ -519,7 +519,7 @@ namespace VelriNex
             {
                 DataRow drv = xmlValuesTable.NewRow();
 
-                drv["fileName"] = RemoveInvalidChars(SCLibrary2.XML.RemoveInvalidXmlChars(xValues[i].GetFileName()));
+                drv["fileName"] = RemoveInvalidChars(ECTSCLibrary2.XML.RemoveInvalidXmlChars(xValues[i].GetFileName()));
 
                 drv["itemCount"] = xValues[i].GetArrayLength();
                 drv["enabled"] = xValues[i].GetEnabled();
@@ -568,7 +568,7 @@ namespace VelriNex
 
             dr1 = xmlLogTable.NewRow();
             dr1["errorCode"] = nError;
-            dr1["errorString"] = SCLibrary2.XML.RemoveInvalidXmlChars(cError);
+            dr1["errorString"] = ECTSCLibrary2.XML.RemoveInvalidXmlChars(cError);
 
             xmlLogTable.Rows.Add(dr1);
 

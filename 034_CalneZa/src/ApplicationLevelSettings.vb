@@ -53,7 +53,7 @@ End Class
 ''' <summary>
 ''' Gestione dei settaggi a livello della Intera Applicazione
 ''' </summary>
-Public Class ApplicationLevelSettings
+Public Class ECTGPSettings
 
 
     ''' <summary>
@@ -77,25 +77,26 @@ Public Class ApplicationLevelSettings
     ''' <summary>
     ''' Creazione dei Settings a livello di applicazione. Usa Application DATA
     ''' </summary>
+    ''' <param name="folder">The special folder the settings live under (callers pass ApplicationData)</param>
     ''' <param name="Appname"></param>
     ''' <remarks></remarks>
-    Public Sub New(ByVal Appname As String)
+    Public Sub New(ByVal folder As Environment.SpecialFolder, ByVal Appname As String)
 
         mAppname = Appname
 
         ' Each folder level is created in turn, the parent first and then its ECT subfolder. Any
         ' failure here is not caught and escapes the constructor.
-        Dim dirdest As String = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\ELVENO Technology"
+        Dim dirdest As String = System.Environment.GetFolderPath(folder) & "\ELVENO Technology"
         If System.IO.Directory.Exists(dirdest) = False Then
             System.IO.Directory.CreateDirectory(dirdest)
         End If
-        dirdest = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\ELVENO Technology\ECT"
+        dirdest = System.Environment.GetFolderPath(folder) & "\ELVENO Technology\ECT"
         If System.IO.Directory.Exists(dirdest) = False Then
             System.IO.Directory.CreateDirectory(dirdest)
         End If
 
-        Dim directoryNAme As String = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\ELVENO Technology\ECT\" & Appname
-        Dim directoryNAme2 As String = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\ELVENO Technology\" & Appname
+        Dim directoryNAme As String = System.Environment.GetFolderPath(folder) & "\ELVENO Technology\ECT\" & Appname
+        Dim directoryNAme2 As String = System.Environment.GetFolderPath(folder) & "\ELVENO Technology\" & Appname
         ' A settings folder found directly under the parent, with no ECT copy yet, is moved into
         ' ECT so its file is kept. The move runs only when the target is missing, because
         ' Directory.Move fails if the destination already exists.

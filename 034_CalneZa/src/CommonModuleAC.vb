@@ -115,13 +115,12 @@ Public Module CommonModuleAC
     End Sub
 
     ''' <summary>
-    ''' A user name is the name of its folder USER\name.USR: the .USR ending is taken off, the
-    ''' rest is trimmed and upper-cased.
+    ''' A user name is the name of its folder USER\name.USR without the ending: a .USR ending
+    ''' is taken off and the rest trimmed, so "DEFAULT.USR" becomes "DEFAULT".
     ''' </summary>
     Public Sub CorreggiUserName(ByRef userName As String)
         userName = Trim(userName)
-        If userName.ToUpper.EndsWith(".USR") Then userName = userName.Substring(0, userName.Length - 4)
-        userName = userName.Trim.ToUpper
+        If userName.ToUpper.EndsWith(".USR") Then userName = userName.Substring(0, userName.Length - 4).Trim
     End Sub
 
     ''' <summary>
@@ -198,6 +197,44 @@ Public Module CommonModuleAC
         End If
         Return column
     End Function
+
+    ''' <summary>
+    ''' Asks the user for a text in frmCustomInputBox, with the prompt (one label a line), an
+    ''' optional note, the default text selected, and * in place of the letters in ParolaMode.
+    ''' cancel tells whether the user cancelled; the default is then returned.
+    ''' </summary>
+    Public Function CustomInputBox(ByVal owner As IWin32Window, ByVal ApplicationMenu As DataSet, ByVal Linguasel As String, ByVal Prompt As String, ByVal Titolo As String, ByVal Note As String, ByVal DefaultValue As String, ByRef cancel As Boolean, ByVal Multiline As Boolean, ByVal ParolaMode As Boolean) As String
+        Using box As New frmCustomInputBox
+            With box.frmCustomInputBox_var
+                .Prompt = Prompt
+                .titolo = Titolo
+                .note = Note
+                .default_Renamed = DefaultValue
+                .defaultLength = Len(DefaultValue)
+                .Risultato = DefaultValue
+                .multiline = Multiline
+                .ParolaMode = ParolaMode
+            End With
+            box.caricoValori(ApplicationMenu, Linguasel)
+            box.ShowDialog(owner)
+            cancel = box.frmCustomInputBox_var.cancel
+            Return box.frmCustomInputBox_var.Risultato
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' A text of the menus with its arguments put in place of its %s placeholders (see
+    ''' Stringclass.sprintf). Without arguments the text is returned as it is.
+    ''' </summary>
+    Public Function DatoCondito(ByVal text As String, ByVal args() As String) As String
+        If args Is Nothing Then Return text
+        Return New Stringclass().sprintf(text, args, Nothing, Nothing, Nothing)
+    End Function
+
+    ''' <summary>What a window of the charting tool is asked for through its NotifyRequest event.</summary>
+    Public Enum EcuDialogNotificationFlags
+        NOTIFY_REQUEST = 1
+    End Enum
 
     ''' <summary>What frmCustomInputBox shows and hands back.</summary>
     Public Structure FrmCustomInputBox_var_type

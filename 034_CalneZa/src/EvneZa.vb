@@ -1,6 +1,6 @@
 Option Strict Off
 Option Explicit On
-Imports SCLibrary2
+Imports ECTSCLibrary2
 
 Imports System.Math
 Public Module EvneZa
@@ -1702,7 +1702,7 @@ Public Module EvneZa
         MS18bit = (id And &H1FFFF800) >> 11
     End Sub
 
-    Private Declare Ansi Sub GetLocalTime Lib "kernel32" (ByRef lpSystemTime As TimeModule.SYSTEMTIME)
+    Private Declare Ansi Sub GetLocalTime Lib "kernel32" (ByRef lpSystemTime As SYSTEMTIME)
 
     ''' <summary>
     ''' Appends a line to ErrorLog.log only while ErrorLog.ask exists in the log folder. With
@@ -1710,7 +1710,7 @@ Public Module EvneZa
     ''' are each retried for up to one second, after which the line is dropped without error.
     ''' </summary>
     Public Sub InstantErrorLog(stringa As String, timeflag As Boolean)
-        Dim ora As TimeModule.SYSTEMTIME
+        Dim ora As SYSTEMTIME
         Dim prefisso As String = ""
         If System.IO.File.Exists(Directory_Log_File_ECT() & "\ErrorLog.ask") Then
             If timeflag Then

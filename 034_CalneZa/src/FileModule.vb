@@ -338,9 +338,9 @@ Public Module FileModule
         Loaded_DLL_FullPath = ""
         dllHandle = LoadLibrary(dllname)
         If dllHandle <> IntPtr.Zero Then
-            Dim C1 As New List(Of SCLibrary2.Module)
-            C1 = SCLibrary2.DllModules.CollectModules(Process.GetCurrentProcess())
-            For Each mymodule As SCLibrary2.Module In C1
+            Dim C1 As New List(Of ECTSCLibrary2.Module)
+            C1 = ECTSCLibrary2.DllModules.CollectModules(Process.GetCurrentProcess())
+            For Each mymodule As ECTSCLibrary2.Module In C1
                 ' Only the module name is lowered, so dllname must be passed in lower case to
                 ' match.
                 If mymodule.ModuleName.ToLower = dllname Then

@@ -1,5 +1,5 @@
 Imports DevComponents.DotNetBar
-Imports SCLibrary2
+Imports ECTSCLibrary2
 Module FormAndControlModule
 
     Sub SettaFontMenu(forma As Form, Optional BothDirections As Boolean = False)

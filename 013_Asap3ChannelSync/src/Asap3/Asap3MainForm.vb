@@ -319,7 +319,7 @@ Public Class Asap3MainForm
     ''' finds this state already in place.
     ''' </summary>
     Private Sub Asap3MainForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        CommonModuleAC.Register_WM_NORBENIA_x()
+        CommonModuleAC.Register_WM_ECTDN_x()
         av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.FMtZg3H1PF = New ClsWindowMessaging()
         Change_BackgroundImage(My.Resources.logo_200_2015)
 

@@ -48,7 +48,7 @@ Module GlobalState
         HRemoteAppWin = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(vbNullString, "ELVENO_ECTDN_MAINMENU_MSG_MANAGER")
         ' A zero handle means the main-menu window was not found, and nothing is sent.
         If HRemoteAppWin <> 0 Then
-            CalneZa.MessageModule.SuperSendMessage(HRemoteAppWin, ECTSBLibrary2.ECTConst.WM_ECTDN_NOTIFY, 4, aCode)
+            CalneZa.MessageModule.SuperSendMessage(HRemoteAppWin, CalneZa.CommonModuleAC.WM_ECTDN_NOTIFY, 4, aCode)
         End If
     End Sub
 

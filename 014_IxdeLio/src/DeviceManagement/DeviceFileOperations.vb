@@ -524,7 +524,7 @@ Friend Module DeviceFileOperations
                 "DescriptionColumn"
             }
         End If
-        SharedVars.ECTDevicesXMLClassObj.MacroAggiornaListaDevice(ApplicationState.GlobalState.GetDeviceListWindowName(), My.Forms.FrmDeviceList.ListaDeviceSuperGrid, SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, False, My.Forms.FrmDeviceList.SearchTextBox.Text, Elencocolonne, SharedVars.MyAlterParameter, My.Forms.FrmDeviceList.Cursor, firstOption, secondOption, thirdOption, ECTConst.SoftwareCategory.Undefined, New VersionModule.ECTVersion(0, 0, 0, 0))
+        SharedVars.ECTDevicesXMLClassObj.MacroAggiornaListaDevice(ApplicationState.GlobalState.GetDeviceListWindowName(), My.Forms.FrmDeviceList.ListaDeviceSuperGrid, SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, False, My.Forms.FrmDeviceList.SearchTextBox.Text, Elencocolonne, SharedVars.MyAlterParameter, My.Forms.FrmDeviceList.Cursor, firstOption, secondOption, thirdOption, ECTConst.SoftwareCategory.Undefined, New VersionModule.MyVersion(0, 0, 0, 0))
         My.Forms.FrmDeviceList.ListaDeviceSuperGrid.Refresh()
         My.Forms.FrmDeviceList.ListaDeviceSuperGrid.Visible = True
         My.Forms.FrmDeviceList.ListaDeviceSuperGrid.Refresh()

@@ -1,5 +1,5 @@
 Imports ECTDN = ApplicationState.GlobalState
-Imports ECTLib = ECTSBLibrary2.ECTConst
+Imports ECTLib = CalneZa.CommonModuleAC
 
 
 Namespace IxdeLio

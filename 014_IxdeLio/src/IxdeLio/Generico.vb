@@ -19,7 +19,7 @@ Public Module Generico
 
     Public mWindowMessagingClass As ClsWindowMessaging
     Public CommonAboutBox As ECTSBUILibraryAC.AboutBox
-    Public ApplicationLevelSettingsObj As ECTSBLibrary2.ECTGPSettings
+    Public ApplicationLevelSettingsObj As CalneZa.ECTGPSettings
     Public MyRemoteDatabaseManagementStartStopObj As RemoteDeviceManagementStartStopClass
     Public MyRemote32AgentStartStopObj As Remotable32AgentStartStopClass
 

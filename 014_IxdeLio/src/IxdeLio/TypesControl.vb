@@ -98,7 +98,7 @@ Public Class TypesControl
 
         'Aggiorna tutte altre tabelle
         For Each Table As DataTable In ObjXmlDoc.Tables
-            For Each COLUMN As Data.DataColumn In Table.Columns
+            For Each COLUMN As DataColumn In Table.Columns
                 If COLUMN.ColumnName = "CalibrationTypeID" Then
                     For indice As Integer = 0 To Table.Rows.Count - 1
                         ' Only values that exactly match the old ID, including case, are replaced
@@ -302,7 +302,7 @@ Public Class TypesControl
         ' For category 1 the filter starts "File (*.DES)|*.DES|", followed by the CSV filter.
         Filtro &= "File (*." & extention & ")|*." & extention
         Filtro &= "|"
-        Filtro &= BRISATIXConst.filtroCSV
+        Filtro &= ECTConst.filtroCSV
         ' If the file already exists, Yes overwrites it, Cancel aborts and any other answer asks
         ' for a name again.
         Do

@@ -206,7 +206,7 @@ Namespace My
                 If CommandLineOptions.Asap2ExportDeviceFileName <> "" And CommandLineOptions.Asap2ExportIniFile <> "" And CommandLineOptions.Asap2ExportOutputFile <> "" Or CommandLineOptions.AddDescriptorTarget <> "" Or CommandLineOptions.CreateFileName <> "" Or CommandLineOptions.ValidateFileName <> "" Or (CommandLineOptions.PasswordProtectFile <> "" Or CommandLineOptions.UnprotectFile <> "") Then IxdeLio.Generico.SharedVars.SlaveMode = True
                 IxdeLio.Generico.CommonAboutBox = New ECTSBUILibraryAC.AboutBox(My.Application.Info)
                 My.Settings.Upgrade()
-                IxdeLio.Generico.ApplicationLevelSettingsObj = New ECTSBLibrary2.ECTGPSettings(Environment.SpecialFolder.ApplicationData, My.Application.Info.AssemblyName)
+                IxdeLio.Generico.ApplicationLevelSettingsObj = New CalneZa.ECTGPSettings(Environment.SpecialFolder.ApplicationData, My.Application.Info.AssemblyName)
                 isSilent = False
                 ' Startup stops if no database server is found or set up, so the remote interface
                 ' used next is only reached after this succeeds.

@@ -99,7 +99,7 @@ Partial Module StartupModule
     Public ReadCount As Integer
     Public IsFirstRun As Boolean
     Public AboutForm As CalneZa.AboutBox
-    Public AppLevelSettings As CalneZa.ApplicationLevelSettings
+    Public AppLevelSettings As CalneZa.ECTGPSettings
     Public SharedData As RenveRix.EvmeLor
     ''' <summary>
     ''' InitializeApplication uses element 0, so the list must hold at least one node before it

@@ -1,5 +1,5 @@
 Imports CalneZa.EvneZa
-Imports TalvaLor.Costanti
+Imports CalneZa.Costanti
 Imports vb = Microsoft.VisualBasic
 
 

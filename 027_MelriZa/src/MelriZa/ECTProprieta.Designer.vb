@@ -12,7 +12,7 @@ Imports TalvaLor.ClsGridViewPanelParameter
 Imports TalvaLor.ClsCalibrazione
 Imports TalvaLor.ClsSCPanelParameter
 Imports Nevron.Chart
-Imports TalvaLor.Costanti
+Imports CalneZa.Costanti
 Imports TalvaLor.ClsTestoConParametri
 Imports DorroLio.ClsBindings
 Imports DorroLio.ClsCalibrateDBFile

@@ -1,5 +1,5 @@
 Imports System.IO
-Imports CalneZa.BRISATIXConst
+Imports CalneZa.ECTConst
 Imports CalneZa
 Imports W7kHE9rWcbWLx9JQ3mTM
 
@@ -28,14 +28,14 @@ Partial Public Class frmProperties
             Dim memoria As String = ""
 
             Select Case FormController.ActiveControl.VarAddressAndSize.VarSource.Type
-                Case BRISATIXConst.AddressType.Static_Table
+                Case ECTConst.AddressType.Static_Table
                     ' Str puts a leading space before a non-negative number, and Trim removes it,
                     ' so index 5 becomes "*5".
                     memoria = "*" & Trim(Str(FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex))
-                Case BRISATIXConst.AddressType.Numeric
+                Case ECTConst.AddressType.Numeric
                     ' Numeric addresses are shown in hex, so 4096 appears as "0x1000".
                     memoria = "0x" & Hex(FormController.ActiveControl.VarAddressAndSize.VarSource.FullAddressProperty(LavoroTLN.IsGridVisible).ReadOnlyAddressValue)
-                Case BRISATIXConst.AddressType.Factory
+                Case ECTConst.AddressType.Factory
                     memoria = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
             End Select
 

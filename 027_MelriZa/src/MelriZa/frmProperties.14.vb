@@ -9,7 +9,7 @@ Imports GallaNor.CommobjsModule
 Imports CalneZa.FormAndControlModule
 Imports BRISATIXAnagLowLibraryAC
 Imports GallaNor.UtilityModule
-Imports CalneZa.BRISATIXConst
+Imports CalneZa.ECTConst
 Imports CalneZa.StringModule
 Imports GallaNor.SalvataggioFile
 Imports CalneZa.FontModule
@@ -67,14 +67,14 @@ Partial Public Class frmProperties
                     ' Str leaves a leading space before positive numbers, hence Trim. For example,
                     ' a static table index of 12 shows as "*12" and a physical address of 4096
                     ' shows as "0x1000".
-                    Case BRISATIXConst.AddressType.At_Static_Table : CodiceVarAddress = "*" & Trim(Str(FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex))
+                    Case ECTConst.AddressType.At_Static_Table : CodiceVarAddress = "*" & Trim(Str(FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex))
 
-                    Case BRISATIXConst.AddressType.At_Fisic_Address
+                    Case ECTConst.AddressType.At_Fisic_Address
 
                         CodiceVarAddress = "0x" & Hex(FormController.ActiveControl.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.DisplayDefaults.IsGridVisible).ReadOnlyAddressValue())
 
 
-                    Case BRISATIXConst.AddressType.At_Factory_Name : CodiceVarAddress = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
+                    Case ECTConst.AddressType.At_Factory_Name : CodiceVarAddress = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
 
                 End Select
 

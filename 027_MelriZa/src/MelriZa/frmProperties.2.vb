@@ -2,7 +2,7 @@
 Imports NetComm
 Imports DevComponents.DotNetBar
 Imports CalneZa.CommonModuleAC
-Imports CalneZa.BRISATIXConst
+Imports CalneZa.ECTConst
 Imports DorroLio.ModuleDBClass
 Imports ECTSCLibrary
 Imports ECTSCLibrary2

@@ -3,7 +3,7 @@ Imports DevComponents.DotNetBar
 Imports RemoteDeviceManagementStartStop.RemoteDeviceManagementStartStop
 Imports DevComponents.Editors
 Imports RemoteDeviceManagementInterface.IRDMProvider
-Imports CalneZa.BRISATIXConst
+Imports CalneZa.ECTConst
 Imports RemotableChartValueGetSetInterface.IChartRemotableClientInterface
 Imports RemotableChartValueGetSetStartStop.RemotableChartValueGetSetStartStop
 Imports System.Reflection.Emit

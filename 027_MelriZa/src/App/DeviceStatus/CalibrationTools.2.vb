@@ -1262,9 +1262,9 @@ Partial Module CalibrationTools
                             End If
 
                             If hasSamplingType Then
-                                ctrl.SamplingType = CType(CInt(Val(efiDb.EFIDtbTableRecordSet("SamplingType"))), BRISATIXConst.SamplingTypes)
+                                ctrl.SamplingType = CType(CInt(Val(efiDb.EFIDtbTableRecordSet("SamplingType"))), ECTConst.SamplingTypes)
                             Else
-                                ctrl.SamplingType = CType(0, BRISATIXConst.SamplingTypes)
+                                ctrl.SamplingType = CType(0, ECTConst.SamplingTypes)
                                 efiDb.EFIDtbTableRecordSet("SamplingType") = NUM_to_STRINGA_decimali_significativi(CDbl(CInt(ctrl.SamplingType)), 10, ".")
                             End If
 
@@ -1437,21 +1437,21 @@ Partial Module CalibrationTools
                                 If AppContext.AppContext.CommChannels(0).BRISATIXCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
                                     If ctrl.CustomTitle.ToUpper.StartsWith("0X") And (ctrl.tipo = 11 Or ctrl.tipo = 13) Then
                                         If addressText = "" Then
-                                            ctrl.VarAddressAndSize.VarSource.Type = BRISATIXConst.AddressType.AbsoluteFromELF
+                                            ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.AbsoluteFromELF
                                             ctrl.VarAddressAndSize.VarSource.FullAddressProperty(AppState.IsGridVisible).SetAddress(ValEsa(ctrl.CustomTitle))
                                         ElseIf IsNumeric(Replace(addressText, "*", "")) Then
-                                            ctrl.VarAddressAndSize.VarSource.Type = BRISATIXConst.AddressType.StaticByFile
+                                            ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.StaticByFile
                                             ctrl.VarAddressAndSize.VarSource.StaticTableIndex = CInt(Replace(addressText, "*", ""))
                                         Else
-                                            ctrl.VarAddressAndSize.VarSource.Type = BRISATIXConst.AddressType.FactoryNamed
+                                            ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.FactoryNamed
                                             ctrl.VarAddressAndSize.VarSource.FactoryName = addressText
                                         End If
                                     ElseIf ctrl.VarAddressAndSize.VarSource.FactoryName <> "" Then
-                                        ctrl.VarAddressAndSize.VarSource.Type = BRISATIXConst.AddressType.FactoryNamed
+                                        ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.FactoryNamed
                                     ElseIf ctrl.VarAddressAndSize.VarSource.StaticTableIndex >= 0 Then
-                                        ctrl.VarAddressAndSize.VarSource.Type = BRISATIXConst.AddressType.StaticByFile
+                                        ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.StaticByFile
                                     Else
-                                        ctrl.VarAddressAndSize.VarSource.Type = BRISATIXConst.AddressType.ParolaPura
+                                        ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.ParolaPura
                                     End If
                                 Else
                                     ' VB gives And priority over Or. The first group therefore
@@ -1459,18 +1459,18 @@ Partial Module CalibrationTools
                                     ' either form still requires type 11 or 13.
                                     If (ctrl.CustomTitle.ToUpper.StartsWith("0X") Or ctrl.CustomTitle.ToUpper.Contains("H(*") And ctrl.CustomTitle.EndsWith(")")) And (ctrl.tipo = 11 Or ctrl.tipo = 13) Then
                                         If addressText = "" Then
-                                            ctrl.VarAddressAndSize.VarSource.Type = BRISATIXConst.AddressType.AbsoluteFromELF
+                                            ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.AbsoluteFromELF
                                             ctrl.VarAddressAndSize.VarSource.FullAddressProperty(AppState.IsGridVisible).SetAddress(ValEsa(ctrl.CustomTitle))
                                         ElseIf IsNumeric(Replace(addressText, "*", "")) Then
-                                            ctrl.VarAddressAndSize.VarSource.Type = BRISATIXConst.AddressType.StaticByFile
+                                            ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.StaticByFile
                                             ctrl.VarAddressAndSize.VarSource.StaticTableIndex = CInt(Replace(addressText, "*", ""))
                                         Else
-                                            ctrl.VarAddressAndSize.VarSource.Type = BRISATIXConst.AddressType.ParolaPura
+                                            ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.ParolaPura
                                         End If
                                     ElseIf ctrl.VarAddressAndSize.VarSource.StaticTableIndex >= 0 Then
-                                        ctrl.VarAddressAndSize.VarSource.Type = BRISATIXConst.AddressType.StaticByFile
+                                        ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.StaticByFile
                                     Else
-                                        ctrl.VarAddressAndSize.VarSource.Type = BRISATIXConst.AddressType.ParolaPura
+                                        ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.ParolaPura
                                     End If
                                 End If
 

@@ -2,7 +2,7 @@ Imports DevComponents.DotNetBar
 Imports DevComponents.DotNetBar.SuperGrid
 Imports System.Threading
 Imports CalneZa
-Imports SCLibrary
+Imports ECTSCLibrary
 Imports System.IO
 Imports System.Xml
 Imports System.Data.SqlClient

@@ -647,7 +647,7 @@ Namespace App.DeviceWorkspace
                     If frozen2 = True Then
                         xmlDataString = System.IO.File.ReadAllText(pathdtb_full)
                         Dim tempByteArray As Byte() = CalneZa.BriraLix.cooler()
-                        xmlDataString = SCLibrary.StringCipher.Decrypt(xmlDataString, CalneZa.StringModule.PULISCI_STRINGA(System.Text.Encoding.ASCII.GetString(tempByteArray, 0, 100)))
+                        xmlDataString = ECTSCLibrary.StringCipher.Decrypt(xmlDataString, CalneZa.StringModule.PULISCI_STRINGA(System.Text.Encoding.ASCII.GetString(tempByteArray, 0, 100)))
 
                     Else
                         xmlDataString = System.IO.File.ReadAllText(pathdtb_full, System.Text.Encoding.GetEncoding(1252))

@@ -1,5 +1,5 @@
 Imports CalneZa.ECTConst
-Imports SCLibrary
+Imports ECTSCLibrary
 Imports System.IO
 Imports System.Text
 Imports System.Xml
@@ -369,7 +369,7 @@ Partial Module CalibrationWindowLoader
 
                     Dim myTempStore As Byte() = CalneZa.BriraLix.cooler
                     objXmlString = System.IO.File.ReadAllText(dbPath)
-                    objXmlString = SCLibrary.StringCipher.Decrypt(objXmlString, CalneZa.StringModule.PULISCI_STRINGA(Text.Encoding.ASCII.GetString(myTempStore, 0, 100)))
+                    objXmlString = ECTSCLibrary.StringCipher.Decrypt(objXmlString, CalneZa.StringModule.PULISCI_STRINGA(Text.Encoding.ASCII.GetString(myTempStore, 0, 100)))
 
                 Else
                     ' Code page 1252 maps bytes above 0x7F to Western European characters.

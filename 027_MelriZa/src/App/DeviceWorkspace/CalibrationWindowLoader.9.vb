@@ -767,7 +767,7 @@ Partial Module CalibrationWindowLoader
         ' Encrypt returns, and that text is built from the file just written.
         If encrypt Then
             Dim pla As String = File.ReadAllText(xml_path)
-            Dim cipher As String = SCLibrary.StringCipher.Encrypt(pla, cipherKey)
+            Dim cipher As String = ECTSCLibrary.StringCipher.Encrypt(pla, cipherKey)
             File.WriteAllText(xml_path, cipher)
         End If
     End Sub

@@ -1,0 +1,109 @@
+Imports System.IO
+
+''' <summary>
+''' The temporary files of the suite, kept in the ECT folder of the system's temp folder.
+''' </summary>
+Public NotInheritable Class FileSystem
+
+    Private Sub New()
+    End Sub
+
+    Private Shared Function TempFolder() As String
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "ECT")
+        Directory.CreateDirectory(folder)
+        Return folder
+    End Function
+
+    ''' <summary>A new, empty file in the ECT temp folder, with a name no other file has.</summary>
+    Public Shared Function GetECTTempFileName() As String
+        Dim fileName As String = Path.Combine(TempFolder(), Guid.NewGuid().ToString("N") & ".tmp")
+        File.Create(fileName).Dispose()
+        Return fileName
+    End Function
+
+    ''' <summary>
+    ''' Deletes the files of the ECT temp folder made at or after since, such as those of the
+    ''' session that is closing. A file still in use is left.
+    ''' </summary>
+    Public Shared Sub DeleteTemporaryFilesSinceDate(ByVal since As DateTime)
+        For Each fileName As String In Directory.GetFiles(TempFolder())
+            If File.GetCreationTime(fileName) >= since Then
+                Try
+                    File.Delete(fileName)
+                Catch ex As IOException
+                Catch ex As UnauthorizedAccessException
+                End Try
+            End If
+        Next
+    End Sub
+
+End Class
+
+''' <summary>The running session of the program.</summary>
+Public NotInheritable Class SessionInfo
+
+    Public Shared ReadOnly Current As New SessionInfo
+
+    ''' <summary>When the process started.</summary>
+    Public ReadOnly StartTime As DateTime = Process.GetCurrentProcess().StartTime
+
+    Private Sub New()
+    End Sub
+
+End Class
+
+''' <summary>DataTable filter helpers.</summary>
+Public NotInheritable Class Data
+
+    Private Sub New()
+    End Sub
+
+    ''' <summary>
+    ''' value as a literal inside a quoted DataTable filter: quotes are doubled and the
+    ''' wildcards * and % and the brackets are enclosed in brackets.
+    ''' </summary>
+    Public Shared Function EscapeLikeValue(ByVal value As String) As String
+        Dim result As New System.Text.StringBuilder(value.Length)
+        For Each c As Char In value
+            Select Case c
+                Case "]"c, "["c, "%"c, "*"c
+                    result.Append("[").Append(c).Append("]")
+                Case "'"c
+                    result.Append("''")
+                Case Else
+                    result.Append(c)
+            End Select
+        Next
+        Return result.ToString
+    End Function
+
+End Class
+
+''' <summary>A DLL loaded in a process: its file name and its folder.</summary>
+Public Class [Module]
+
+    Public ReadOnly ModuleName As String
+    Public ReadOnly ModulePath As String
+
+    Public Sub New(ByVal moduleName As String, ByVal modulePath As String)
+        Me.ModuleName = moduleName
+        Me.ModulePath = modulePath
+    End Sub
+
+End Class
+
+''' <summary>The DLLs a process has loaded.</summary>
+Public NotInheritable Class DllModules
+
+    Private Sub New()
+    End Sub
+
+    Public Shared Function CollectModules(ByVal process As Process) As List(Of [Module])
+        Dim result As New List(Of [Module])
+        For Each loaded As ProcessModule In process.Modules
+            result.Add(New [Module](loaded.ModuleName, Path.GetDirectoryName(loaded.FileName)))
+        Next
+        Return result
+    End Function
+
+End Class
