@@ -649,7 +649,7 @@ Module MainMenuStartup
             password = Trim(FormAndControlModule.Gestione_InputBox(My.Forms.MainMenuForm, My.Application.Info.Title, LanguageHelper.MainMenuData, LanguageHelper.CommonMenuData, ProductName, 5, New String() {}, defaultValue, allowedChars, cancelled, allowEmpty))
             If cancelled Then Exit Sub
         Loop While password.Length < 1 Or password.Length > 10
-        plainText = RegistryUtilityModule.GetEFIRegistryTree()
+        plainText = RegistryUtilityModule.GetELVENORegistryTree()
         Try
             Directory.CreateDirectory(FileModule.GetTemporaryDirectory() & "\EFI")
         Catch ex As Exception

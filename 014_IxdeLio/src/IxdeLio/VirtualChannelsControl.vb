@@ -585,7 +585,7 @@ Public Class VirtualChannelsControl
 
         If percorso = "" Then
             ' With no remembered folder, the DEVICE folder under the data directory is used.
-            percorso = EvneZa.GET_Directory_Data_BRISATIX("") & "\DEVICE\"
+            percorso = EvneZa.GET_Directory_Data_ECT("") & "\DEVICE\"
         End If
 
         Dim TEMP_Result As Boolean

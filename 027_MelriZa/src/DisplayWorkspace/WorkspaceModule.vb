@@ -101,7 +101,7 @@ Module WorkspaceModule
         If sNomeFile = "" Then
             Exit Sub
         End If
-        Dim sFileUSR As String = CalneZa.EvneZa.FenmeVia("") & "\USER\" & ClientUtilityModule.LastDeviceName & ".USR"
+        Dim sFileUSR As String = CalneZa.EvneZa.GET_Directory_Data_ECT("") & "\USER\" & ClientUtilityModule.LastDeviceName & ".USR"
         If (Right$(sFileUSR, 1) = "\") Then
             sFileUSR = Left$(sFileUSR, Len(sFileUSR) - 1)
         End If
@@ -300,7 +300,7 @@ Module WorkspaceModule
             BuildExportWorkspace = ""
             Exit Function
         End If
-        Dim sFileUSR As String = CalneZa.EvneZa.FenmeVia("") & "\USER\" & ClientUtilityModule.LastDeviceName & ".USR"
+        Dim sFileUSR As String = CalneZa.EvneZa.GET_Directory_Data_ECT("") & "\USER\" & ClientUtilityModule.LastDeviceName & ".USR"
         If (Right$(sFileUSR, 1) = "\") Then
             sFileUSR = Left$(sFileUSR, Len(sFileUSR) - 1)
         End If
@@ -643,7 +643,7 @@ Module WorkspaceModule
                 End If
                 MainWindowModule.DisableControl_OnLoadDisplayWorkspace()
 
-                Dim sFileUSR As String = CalneZa.EvneZa.FenmeVia("") & "\USER\" & ClientUtilityModule.LastDeviceName & ".USR"
+                Dim sFileUSR As String = CalneZa.EvneZa.GET_Directory_Data_ECT("") & "\USER\" & ClientUtilityModule.LastDeviceName & ".USR"
                 If (Right$(sFileUSR, 1) = "\") Then
                     sFileUSR = Left$(sFileUSR, Len(sFileUSR) - 1)
                 End If
@@ -1010,7 +1010,7 @@ Module WorkspaceModule
                 MainWindowModule.MainTabStrip.RecalcLayout()
                 MainWindowModule.MainTabStrip.Refresh()
 
-                Dim sFileUSR As String = CalneZa.EvneZa.FenmeVia("") & "\USER\" & ClientUtilityModule.LastDeviceName & ".USR"
+                Dim sFileUSR As String = CalneZa.EvneZa.GET_Directory_Data_ECT("") & "\USER\" & ClientUtilityModule.LastDeviceName & ".USR"
                 If (Right$(sFileUSR, 1) = "\") Then
                     sFileUSR = Left$(sFileUSR, Len(sFileUSR) - 1)
                 End If
@@ -1349,7 +1349,7 @@ Module WorkspaceModule
     ''' .USR path.
     ''' </summary>
     Public Function GetUserWorkspaceFile(ByRef sNomeFileTemp As String) As String
-        Dim sFileUSR As String = CalneZa.EvneZa.FenmeVia("") & "\USER\" & ClientUtilityModule.LastDeviceName & ".USR"
+        Dim sFileUSR As String = CalneZa.EvneZa.GET_Directory_Data_ECT("") & "\USER\" & ClientUtilityModule.LastDeviceName & ".USR"
         sNomeFileTemp = CalneZa.EvneZa.GetWorkspaceDirectory(sFileUSR)
         If Not Directory.Exists(sNomeFileTemp) Then
             Try

@@ -54,7 +54,7 @@ Public Class frmSamplingValueList
                 ' Any SamplingType not listed here leaves the Interval cell empty.
                 Select Case CTRLTABELLA.SamplingType
                     Case TalvaLor.SampleType.TimeOnChange_Type, TalvaLor.SampleType.TimeOnRequest_Type, TalvaLor.SampleType.TimePolling_type
-                        SamplingValueList.Rows(ctrl_aggiornabile_counter - 1).Cells("Interval").Value = CalneZa.StringModule.NUM_to_STRINGA(CTRLTABELLA.MinimumSamplingIntervalInSeconds)
+                        SamplingValueList.Rows(ctrl_aggiornabile_counter - 1).Cells("Interval").Value = CalneZa.StringModule.NUM_to_STRINGA_decimali_significativi(CTRLTABELLA.MinimumSamplingIntervalInSeconds)
                     Case TalvaLor.SampleType.Disabled_Type
                         SamplingValueList.Rows(ctrl_aggiornabile_counter - 1).Cells("Interval").Value = Trim(TRADUCI_TRAMITE_DIZIONARIO_LINGUA_SACRED("frmSamplingValueList", "DISABLED", Nothing))
                     Case TalvaLor.SampleType.Continous
