@@ -180,7 +180,9 @@ Public Module RegistryUtilityModule
                 SetJalriRiaSettingRegistryValue(ValueName, ReturnValue)
             End If
         ElseIf Not Defaultvalue Is Nothing Then
-            ' The default is stored under the current user so the next read finds it there.
+            ' The default is returned, and stored under the current user so the next read finds it
+            ' there.
+            ReturnValue = Defaultvalue
             SetJalriRiaSettingRegistryValue(ValueName, Defaultvalue)
         End If
         Return ReturnValue

@@ -1,0 +1,138 @@
+Imports System.IO
+Imports CalneZa
+Imports GallaNor
+Imports Xunit
+
+' The common library (034 CalneZa with 031 GallaNor on top): one test a job, then the error paths.
+Public Class CommonLibraryTests
+
+    <Fact>
+    Public Sub RawAndEngineeringValuesConvertBothWaysThroughAScaling()
+        ' eng = raw * 0.5 - 40 (G2 = 0, O2 = 1), one unsigned byte.
+        Dim sc As New ScaleConverter(0.5, -40, 0, 1)
+        Assert.Equal(10.0, sc.Bintoing_X(100, 1, False))
+        Assert.Equal(100UL, sc.Ingtobin_X(10, 1, False))
+        ' Signed: 0xFF is -1, and -1 is written back as 0xFF.
+        Assert.Equal(-40.5, sc.Bintoing_X(255, 1, True))
+        Assert.Equal(255UL, sc.Ingtobin_X(-40.5, 1, True))
+    End Sub
+
+    <Fact>
+    Public Sub OutOfRangeValuesAreClampedAndFlagged()
+        Dim sc As New ScaleConverter(0.5, -40, 0, 1)
+        Dim clamped As Boolean
+        Assert.Equal(255UL, sc.Ingtobin_X(1000, 1, False, clamped))
+        Assert.True(clamped)
+        Assert.Equal(0UL, sc.Ingtobin_X(-1000, 1, False, clamped))
+        Assert.True(clamped)
+        ' A zero denominator reads as infinity, and more than 4 bytes as 0.
+        Assert.Equal(Double.PositiveInfinity, New ScaleConverter(1, 0, 0, 0).Bintoing_X(1, 1, False))
+        Assert.Equal(0.0, sc.Bintoing_X(1, 5, False))
+    End Sub
+
+    <Fact>
+    Public Sub FormulaBecomesALinearScaling()
+        Dim vars As New Dictionary(Of String, CalibrationValueStructureAndContent)
+        vars("K") = New CalibrationValueStructureAndContent With {.Value = 2}
+        Dim mn, mx, g1, o1, g2, o2 As Double
+        Assert.True(EvneZa.GetFormulaScaling("#B*{K}+10", vars, 1, False, mn, mx, g1, o1, g2, o2))
+        Assert.Equal(10.0, mn)
+        Assert.Equal(520.0, mx)
+        Assert.Equal(2.0, g1)
+        Assert.Equal(10.0, o1)
+        Assert.Equal(0.0, g2)
+        Assert.Equal(1.0, o2)
+        ' A decreasing formula still gives min <= max.
+        Assert.True(EvneZa.GetFormulaScaling("100-#B", vars, 1, False, mn, mx, g1, o1, g2, o2))
+        Assert.Equal(-155.0, mn)
+        Assert.Equal(100.0, mx)
+        ' An unknown name, or no list, fails.
+        Assert.False(EvneZa.GetFormulaScaling("#B*{X}", vars, 1, False, mn, mx, g1, o1, g2, o2))
+        Assert.False(EvneZa.GetFormulaScaling("#B*{K}", Nothing, 1, False, mn, mx, g1, o1, g2, o2))
+    End Sub
+
+    <Fact>
+    Public Sub TabTextBecomesTheCalibrationArray()
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "ect-tab-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Try
+            Dim tabFile As String = Path.Combine(dir, "MAP.TAB")
+            File.WriteAllText(tabFile, "  1 2    3" & vbCrLf & "255" & vbCrLf)
+            Dim bytes() As Byte = Nothing
+            Assert.True(ECTCalibrationMethods.CalibrationASCIIFormatOrXML(tabFile))
+            Assert.True(ECTCalibrationMethods.ConvertiTabellaInArrayBase0(tabFile, bytes))
+            Assert.Equal(New Byte() {1, 2, 3, 255}, bytes)
+            Dim binFile As String = Path.Combine(dir, "MAP.BIN")
+            Assert.True(ECTCalibrationMethods.ConvertiTabellaInBinarioBase0(tabFile, binFile))
+            Assert.Equal(bytes, File.ReadAllBytes(binFile))
+
+            ' A value above a byte, a sign or text rejects the table.
+            File.WriteAllText(tabFile, "1 300")
+            Assert.False(ECTCalibrationMethods.CalibrationASCIIFormatOrXML(tabFile))
+            Assert.False(ECTCalibrationMethods.ConvertiTabellaInBinarioBase0(tabFile, binFile))
+            File.WriteAllText(tabFile, "1 -2")
+            Assert.False(ECTCalibrationMethods.CalibrationASCIIFormatOrXML(tabFile))
+            Assert.False(ECTCalibrationMethods.CalibrationASCIIFormatOrXML(Path.Combine(dir, "MAP.TXT")))
+        Finally
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub HexAndStringHelpers()
+        Assert.True(ValidEsa0x("addr 0x1F"))
+        Assert.False(ValidEsa0x("1F"))
+        Assert.Equal(31UL, ValEsa(" 0x1f(abc)"))
+        Assert.Equal(0UL, ValEsa("1F"))
+        Assert.Equal(0UL, ValEsa("0xZZ"))
+        Assert.Equal("FF", HEX_From_Dec(255))
+        Assert.Equal("AB", STRING_FROM_HEX("0A4142", 3))
+        Assert.Equal("", STRING_FROM_HEX("4a", 1))
+        Assert.Equal("3412", FromOneBasedByteArrayToHexString(2, True, New Byte() {0, &H12, &H34}))
+        Assert.Equal("1234", FromOneBasedByteArrayToHexString(2, False, New Byte() {0, &H12, &H34}))
+        Assert.Equal("1010.0011b", BIN_FROM_HEX("0xA3"))
+        Assert.Equal("NAME", PULISCI_STRINGA(vbTab & "NAME" & Chr(0) & "junk", False))
+        Assert.Equal("a &amp; &lt;b&gt;", PULISCI_STRINGA_PER_XML("a & <b>"))
+        Assert.Equal("12_3", MASCHERA_INPUT_STRINGA_CUSTOM("12a3", "0123456789", "_"))
+        Assert.Equal(vbTab & vbTab, tabbi(2))
+    End Sub
+
+    <Fact>
+    Public Sub DatasetCacheStaysBoundedAndKeepsDevices()
+        Dim cache As New DatasetDictionary(2)
+        Dim d As Date
+        cache.SetDataset("devices.xml", True, False, New DataSet, Now, 1)
+        cache.SetDataset("a.xml", True, False, New DataSet, Now, 1)
+        cache.SetDataset("b.xml", True, False, New DataSet, Now, 1)
+        Assert.True(cache.GetFileDate(" DEVICES.XML ", d))
+        Assert.False(cache.GetFileDate("A.XML", d))
+        Assert.True(cache.GetFileDate("B.XML", d))
+        ' A "~" name goes first; Lock makes a busy placeholder for an unknown name.
+        cache.SetDataset("~tmp.xml", True, False, New DataSet, Now, 1)
+        Assert.True(cache.Lock("c.xml", 1))
+        Assert.True(cache.IsBusy("C.XML"))
+        Assert.False(cache.GetFileDate("~TMP.XML", d))
+        Assert.True(cache.GetFileDate("DEVICES.XML", d))
+        cache.UnLock("C.XML")
+        Assert.False(cache.IsBusy("C.XML"))
+        ' A cached entry whose file is gone is stale.
+        Dim ds As DataSet = Nothing, t As Integer
+        Assert.False(cache.GetDataset("DEVICES.XML", ds, d, t))
+        Assert.NotNull(ds)
+    End Sub
+
+    <Fact>
+    Public Sub SettingIsWrittenAndReadBackThroughTheRegistry()
+        Dim name As String = "Test" & Guid.NewGuid().ToString("N")
+        SetJalriRiaSettingRegistryValue(name, "C:\ECT")
+        Assert.Equal("C:\ECT", GetJalriRiaSettingRegistryValue(name))
+        Assert.Equal("C:\ECT", GetJalriRiaSettingRegistryValue(False, name, "other"))
+        ' A missing value gives Nothing, or the default given, which is stored for the next read.
+        Dim other As String = name & "X"
+        Assert.Null(GetJalriRiaSettingRegistryValue(other))
+        Assert.Equal("7", GetJalriRiaSettingRegistryValue(other, "7"))
+        Assert.Equal("7", GetJalriRiaSettingRegistryValue(other))
+        Assert.Null(GetKey32("HKEY_NOWHERE\Software", False))
+    End Sub
+
+End Class
