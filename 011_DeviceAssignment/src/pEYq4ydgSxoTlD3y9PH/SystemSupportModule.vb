@@ -64,7 +64,7 @@ Public Module SystemSupportModule
                 cds.cbData = mData.StructureSize
                 cds.dwData = System.IntPtr.Zero
                 cds.lpData = ipBuffer
-                CalneZa.MessageModule.SuperSendMessageCopy(windowHandle, CalneZa.ConstantsModule.WM_COPYDATA, 1001, cds)
+                CalneZa.MessageModule.SuperSendMessageCopy(windowHandle, CalneZa.MessageModule.WM_COPYDATA, 1001, cds)
             End If
 #End Region
 #Region "CALIBRAZIONE"
@@ -78,7 +78,7 @@ Public Module SystemSupportModule
                 cds.cbData = mData.StructureSize
                 cds.dwData = System.IntPtr.Zero
                 cds.lpData = ipBuffer
-                CalneZa.MessageModule.SuperSendMessageCopy(windowHandle, CalneZa.ConstantsModule.WM_COPYDATA, 1001, cds)
+                CalneZa.MessageModule.SuperSendMessageCopy(windowHandle, CalneZa.MessageModule.WM_COPYDATA, 1001, cds)
             End If
 #End Region
         Catch
@@ -106,7 +106,7 @@ Public Module SystemSupportModule
                     cds.cbData = mData.StructureSize
                     cds.dwData = System.IntPtr.Zero
                     cds.lpData = ipBuffer
-                    CalneZa.MessageModule.SuperSendMessageCopy(windowHandle, CalneZa.ConstantsModule.WM_COPYDATA, 1301, cds)
+                    CalneZa.MessageModule.SuperSendMessageCopy(windowHandle, CalneZa.MessageModule.WM_COPYDATA, 1301, cds)
                 End If
             End If
 #End Region
@@ -122,7 +122,7 @@ Public Module SystemSupportModule
                     cds.cbData = mData.StructureSize
                     cds.dwData = System.IntPtr.Zero
                     cds.lpData = ipBuffer
-                    CalneZa.MessageModule.SuperSendMessageCopy(windowHandle, CalneZa.ConstantsModule.WM_COPYDATA, 1301, cds)
+                    CalneZa.MessageModule.SuperSendMessageCopy(windowHandle, CalneZa.MessageModule.WM_COPYDATA, 1301, cds)
                 End If
             End If
 #End Region
