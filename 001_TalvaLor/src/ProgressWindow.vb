@@ -1,10 +1,12 @@
 ''' <summary>
-''' The progress window of a programming job: a status text, a progress bar and the bit rate of the
+''' The progress window of a programming job: two titles, a status text, a progress bar and the bit rate of the
 ''' line. Esc asks the job to stop; the job reads and clears AbortRequested (InterruzioneRichiesta).
 ''' </summary>
 Public Class ProgressWindow
     Inherits Form
 
+    Public ReadOnly Title1 As New Label With {.Dock = DockStyle.Top}
+    Public ReadOnly Title2 As New Label With {.Dock = DockStyle.Top}
     Public ReadOnly TestoStato As New Label With {.Dock = DockStyle.Fill}
     Public ReadOnly TProgressBar As New ProgressBar With {.Dock = DockStyle.Bottom, .Maximum = 100}
     Public ReadOnly BitRateLabel As New Label With {.Dock = DockStyle.Bottom}
@@ -19,20 +21,14 @@ Public Class ProgressWindow
         End Set
     End Property
 
-    Public Property Title As String
-        Get
-            Return Text
-        End Get
-        Set(value As String)
-            Text = value
-        End Set
-    End Property
-
     Public Sub New()
         ClientSize = New Size(420, 140)
         StartPosition = FormStartPosition.CenterScreen
         KeyPreview = True
+        Name = "ProgressWindow"
         Controls.Add(TestoStato)
+        Controls.Add(Title2)
+        Controls.Add(Title1)
         Controls.Add(BitRateLabel)
         Controls.Add(TProgressBar)
     End Sub
