@@ -1,0 +1,255 @@
+/* Stand-in for EcbClientDLL.dll, the client library of the ECU communication server
+ * ("ECServer TCP/IP"), and for the server and the ECU behind it. Built as Bin/EcbClientDLL.dll.
+ * openCommunication accepts an address of this machine only; the ECU memory is one image file,
+ * <temp>/EcbClientDLL-ecu.img, shared by every program of the suite (bytes never written read as
+ * 0); the static-table start address is the 32-bit word, most significant byte first, at image
+ * address 0 (0 there means no table); every CAN frame sent is answered by one frame with the same
+ * data on the answer id the interface was set to; the permission key read is all zeros: it grants
+ * nothing. Only the ecbObj_ functions that SyneBex and CtrlWinClass declare are here. */
+#include <arpa/inet.h>
+#include <fcntl.h>
+#include <netinet/in.h>
+#include <signal.h>
+#include <stdio.h>
+#include <stdlib.h>
+#include <string.h>
+#include <sys/socket.h>
+#include <unistd.h>
+
+typedef unsigned char byte;
+
+typedef struct { short idr[4]; byte nbytes; short data[8]; } can_pkt;      /* TipoPacchettoCan_Ext */
+typedef struct { unsigned int memAddr, memAddrEnd; byte idDevice, value; } var_location;
+typedef struct { short allMyChannelsAreWorking; byte idDevice, protVers; int baseCANId, maskCANId; } short_info;
+
+static int connected, last_error;
+static char server_ip[64];
+static unsigned int answer_id;
+static can_pkt queue[256];
+static int q_head, q_count;
+
+static const char *temp_dir(void) { const char *t = getenv("TMPDIR"); return (t && *t) ? t : "/tmp"; }
+
+static void temp_path(char *out, size_t n, const char *name) { snprintf(out, n, "%s/%s", temp_dir(), name); }
+
+static int open_image(void) {
+    char path[512];
+    temp_path(path, sizeof path, "EcbClientDLL-ecu.img");
+    return open(path, O_RDWR | O_CREAT, 0666);
+}
+
+static byte image_io(unsigned int address, byte *buffer, int length, int write) {
+    int fd;
+    ssize_t done;
+    if (!connected || length <= 0) { last_error = -1; return 0; }
+    fd = open_image();
+    if (fd < 0) { last_error = -2; return 0; }
+    if (write) done = pwrite(fd, buffer, length, address);
+    else {
+        memset(buffer, 0, length);
+        done = pread(fd, buffer, length, address);
+        if (done >= 0) done = length;
+    }
+    close(fd);
+    last_error = (done == length) ? 1 : -2;
+    return done == length;
+}
+
+static void answer(const byte *data, int length) {
+    while (length > 0) {
+        can_pkt *p = &queue[(q_head + q_count) % 256];
+        int i, n = length > 8 ? 8 : length;
+        if (q_count == 256) return;
+        memset(p, 0, sizeof *p);
+        for (i = 0; i < 4; i++) p->idr[i] = (answer_id >> (8 * (3 - i))) & 0xFF;
+        p->nbytes = n;
+        for (i = 0; i < n; i++) p->data[i] = data[i];
+        q_count++;
+        data += n;
+        length -= n;
+    }
+}
+
+byte ecbObj_openCommunication(const char *ipAddress, unsigned short port) {
+    struct sockaddr_in a;
+    int s = socket(AF_INET, SOCK_DGRAM, 0);
+    (void)port;
+    memset(&a, 0, sizeof a);
+    a.sin_family = AF_INET;
+    /* The server runs on this machine: an address it can bind to is one of its own. */
+    connected = s >= 0 && ipAddress && inet_pton(AF_INET, ipAddress, &a.sin_addr) == 1 &&
+                bind(s, (struct sockaddr *)&a, sizeof a) == 0;
+    if (s >= 0) close(s);
+    if (connected) snprintf(server_ip, sizeof server_ip, "%s", ipAddress);
+    last_error = connected ? 1 : -1;
+    return connected;
+}
+
+byte ecbObj_closeCommunication(void) { connected = 0; q_count = 0; return 1; }
+byte ecbObj_isConnected(void) { return connected; }
+byte ecbObj_interfaceIsPresent(void) { return connected; }
+
+int ecbObj_getErrorCodeLastOperation(int *subCode) { *subCode = 0; return last_error; }
+
+byte ecbObj_GetID(const char *clientName, short *client_Id) {
+    if (!connected || !clientName) return 0;
+    *client_Id = (short)(getpid() % 32000 + 1);
+    return 1;
+}
+
+/* One client at a time holds the server: the holder's process id is kept in a lock file. */
+static int lock_owner(void) {
+    char path[512];
+    int pid = 0;
+    FILE *f;
+    temp_path(path, sizeof path, "EcbClientDLL-lock.pid");
+    f = fopen(path, "r");
+    if (f) { if (fscanf(f, "%d", &pid) != 1) pid = 0; fclose(f); }
+    if (pid > 0 && pid != getpid() && kill(pid, 0) != 0) pid = 0;
+    return pid;
+}
+
+static void set_owner(int pid) {
+    char path[512];
+    FILE *f;
+    temp_path(path, sizeof path, "EcbClientDLL-lock.pid");
+    f = fopen(path, "w");
+    if (f) { fprintf(f, "%d\n", pid); fclose(f); }
+}
+
+byte ecbObj_SetLock(void) {
+    int owner = lock_owner();
+    if (!connected || (owner && owner != getpid())) return 0;
+    set_owner(getpid());
+    return 1;
+}
+
+byte ecbObj_SetUnlock(void) {
+    if (!connected || lock_owner() != getpid()) return 0;
+    set_owner(0);
+    return 1;
+}
+
+byte ecbObj_IsMyTurn(void) { int owner = lock_owner(); return connected && (!owner || owner == getpid()); }
+
+byte ecbObj_enableWrenCAN(void) { return connected; }
+byte ecbObj_disableWrenCAN(void) { return connected; }
+byte ecbObj_setSpacingTransmissionTime(int spt) { (void)spt; return connected; }
+byte ecbObj_clearBufferInterface(void) { q_count = 0; return connected; }
+
+const char *ecbObj_getCANBitRateList(int *optionCount) { *optionCount = 4; return "125;250;500;1000"; }
+
+const char *ecbObj_listaServerRemotiAttivi(int *numServers) {
+    static char list[384];
+    char host[256] = "localhost";
+    gethostname(host, sizeof host - 1);
+    snprintf(list, sizeof list, "%s,%s;", host, connected ? server_ip : "127.0.0.1");
+    *numServers = 1;
+    return list;
+}
+
+byte ecbObj_readHwPermissionKeyWithFlag(byte *arrayAutorizzazioni, int dim, byte realRead) {
+    (void)realRead;
+    if (!connected) { last_error = -1; return 0; }
+    memset(arrayAutorizzazioni, 0, dim);
+    return 1;
+}
+
+byte ecbObj_identificazioneInterfaccia(int *versioneFW, int *numSeriale, int *codiceCliente) {
+    if (!connected) return 0;
+    *versioneFW = 0x01000000;
+    *numSeriale = 0;
+    *codiceCliente = 0;
+    return 1;
+}
+
+static byte set_interface(int idCANBase, int baudRate, byte *baudrateChanged, byte *busSet) {
+    answer_id = (unsigned int)idCANBase;
+    *baudrateChanged = connected && baudRate > 0;
+    if (busSet) *busSet = connected;
+    return connected;
+}
+
+byte ecbObj_setCANInterfaceParameters(int idCANBase, int idCANMask, int baudRate, byte *baudrateChanged) {
+    (void)idCANMask;
+    return set_interface(idCANBase, baudRate, baudrateChanged, NULL);
+}
+
+byte ecbObj_setCommIntefaceSettings(int idCANBase, int idCANMask, int baudRate, byte *baudrateChanged, byte outBus, byte *busSet) {
+    (void)idCANMask; (void)outBus;
+    return set_interface(idCANBase, baudRate, baudrateChanged, busSet);
+}
+
+byte ecbObj_setCommIntefaceSettingsWithExtID(int idCANBase, int idCANMask, int baudRate, byte *baudrateChanged, byte outBus, byte *busSet, byte extendedIDFlag, int extID_18BitsMSB) {
+    byte r = set_interface(idCANBase, baudRate, baudrateChanged, busSet);
+    (void)idCANMask; (void)outBus;
+    if (extendedIDFlag) answer_id = ((unsigned int)extID_18BitsMSB << 11) | ((unsigned int)idCANBase & 0x7FF);
+    return r;
+}
+
+byte ecbObj_getStaticTableStartAddress(byte idCANBase, short cpVersion, unsigned int *startAddress, int letturaDiretta) {
+    byte b[4];
+    (void)idCANBase; (void)cpVersion; (void)letturaDiretta;
+    if (!image_io(0, b, 4, 0)) return 0;
+    *startAddress = ((unsigned int)b[0] << 24) | (b[1] << 16) | (b[2] << 8) | b[3];
+    if (*startAddress == 0) *startAddress = 0xFFFFFFFFu;
+    return 1;
+}
+
+byte ecbObj_Set1_8BytesArrayToRealAddress(byte idCANBase, unsigned int address, byte *buffer, byte nByte, short cpVersion) {
+    (void)idCANBase; (void)cpVersion;
+    return image_io(address, buffer, nByte, 1);
+}
+
+byte ecbObj_Get1_8BytesArrayFromRealAddress(byte idCANBase, unsigned int address, short nByte, short cpVersion, int flag, byte *buffer) {
+    (void)idCANBase; (void)cpVersion; (void)flag;
+    return image_io(address, buffer, nByte, 0);
+}
+
+byte ecbObj_letturaBloccoMemoriaECU(byte idCANBase, unsigned int address, int length, int bloccoStandard, byte *buffer) {
+    (void)idCANBase; (void)bloccoStandard;
+    return image_io(address, buffer, length, 0);
+}
+
+/* Each entry names one ECU byte by its address; Value gets that byte from the image. */
+byte ecbObj_letturaDatiConsistentiFinestreAttiveWithMaskCan(var_location *varLocation, int *dimVarLocation, short_info *shortInfo, int dimShortInfo) {
+    int i;
+    for (i = 0; i < *dimVarLocation; i++)
+        if (!image_io(varLocation[i].memAddr, &varLocation[i].value, 1, 0)) return 0;
+    for (i = 0; i < dimShortInfo; i++) shortInfo[i].allMyChannelsAreWorking = 1;
+    return 1;
+}
+
+byte ecbObj_readCanPkt(can_pkt *canpkt) {
+    if (!connected) return 0;
+    if (q_count == 0) {
+        memset(canpkt, 0, sizeof *canpkt);
+        canpkt->idr[0] = -1;
+        return 1;
+    }
+    *canpkt = queue[q_head];
+    q_head = (q_head + 1) % 256;
+    q_count--;
+    return 1;
+}
+
+byte ecbObj_scritturaPacchettoCan(byte idCANBase, byte comandoLunghezza, int lunghezza, byte *buffer) {
+    (void)idCANBase; (void)comandoLunghezza;
+    if (!connected) return 0;
+    answer(buffer, lunghezza);
+    return 1;
+}
+
+byte ecbObj_writeBufferToCAN(int id, byte extendedIdFlag, byte *buffer, int lunghezza, int flags) {
+    (void)id; (void)extendedIdFlag; (void)flags;
+    if (!connected) return 0;
+    answer(buffer, lunghezza);
+    return 1;
+}
+
+byte ecbObj_sendCanPkts(byte idCANBase, int sizeBuff, byte *buffer, byte flags) {
+    (void)idCANBase; (void)flags;
+    if (!connected) return 0;
+    answer(buffer, sizeBuff);
+    return 1;
+}
