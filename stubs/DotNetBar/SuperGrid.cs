@@ -449,7 +449,7 @@ namespace DevComponents.DotNetBar.SuperGrid
         public event EventHandler<GridCellValueChangedEventArgs> CellValueChanged;
         public event EventHandler<GridBeforeExpandEventArgs> BeforeExpand;
         public event EventHandler<GridEventArgs> SelectionChanged;
-        public new event EventHandler<GridScrollEventArgs> Scroll;
+        public event EventHandler<GridScrollEventArgs> Scroll;
         public event EventHandler<GridUpdateCellDisplayRangesEventArgs> UpdateCellDisplayRanges;
 
         internal bool RaiseBeforeExpand(GridContainer c)
