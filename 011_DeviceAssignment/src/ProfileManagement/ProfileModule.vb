@@ -881,9 +881,9 @@ Module ProfileModule
 
         ' An existing .PDBX is never replaced. A missing template or a failed copy exits silently.
         If Not File.Exists(path_nome & Chr(92) & nome_fuori_comando & ".PDBX") Then
-            If File.Exists(EvneZa.GET_Directory_Installation_ECT("") & "\templates\template.XDBX") Then
+            If File.Exists(ELVENODbModule.GetSettingsTemplateDatabasename()) Then
                 Try
-                    My.Computer.FileSystem.CopyFile(EvneZa.GET_Directory_Installation_ECT("") & "\templates\template.XDBX", path_nome & Chr(92) & nome_fuori_comando & ".PDBX", True)
+                    My.Computer.FileSystem.CopyFile(ELVENODbModule.GetSettingsTemplateDatabasename(), path_nome & Chr(92) & nome_fuori_comando & ".PDBX", True)
                 Catch ex As Exception
                     Exit Sub
                 End Try
