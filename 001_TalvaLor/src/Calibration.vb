@@ -409,7 +409,7 @@ Partial Public Class Calibration
     ''' Shows a localized prompt by ID, or in silent mode returns a result without showing
     ''' anything. The silent branch returns before IsPickerShowing is touched.
     ''' </summary>
-    Public Function Filtered_Gestione_MsgBox(ByVal silent_mode As Boolean, ByVal owner As System.Windows.Forms.Form, ByVal ApplicationMenu As DataSet, ByVal CommonMenu As DataSet, ByVal LinguaSel As String, ByVal MyStyle As MsgBoxStyle, ByVal ID As Short, Optional ByVal Arg() As String = Nothing) As MsgBoxResult
+    Public Function Filtered_Gestione_MsgBox(ByVal silent_mode As Boolean, ByVal owner As System.Windows.Forms.Form, ByVal ApplicationMenu As DataSet, ByVal CommonMenu As DataSet, ByVal LinguaSel As String, ByVal MyStyle As MsgBoxStyle, ByVal ID As Short, ByVal ParamArray Arg() As String) As MsgBoxResult
 
 
         If silent_mode Then

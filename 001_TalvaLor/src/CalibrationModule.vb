@@ -1,6 +1,6 @@
 Imports CalneZa
 Imports GallaNor.MemDeclaration
-Imports DorroLio.ELVENODbModule
+Imports DorroLio.EFIDbModule
 Imports System.IO.Path
 Public Module CalibrationModule
 

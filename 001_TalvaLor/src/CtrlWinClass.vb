@@ -98,7 +98,7 @@ Public Class CtrlWinClass
     Public CustomSliderManagement As Boolean = False
     Public SliderEnabled As Boolean = False
     Public SliderNonAutomaticDisabling As Boolean = False
-    Public SliderMaximumPercentageChange As Integer = BRISATIXConst.CONST_DEFAULT_maxchangesteppercentage
+    Public SliderMaximumPercentageChange As Integer = ECTConst.CONST_DEFAULT_maxchangesteppercentage
     Public SliderChangeInstantlyApplied As Boolean = False
     Public GaugeRequestedDivider As Integer = 0
     Public GaugeDelay As Double = 0.5
@@ -151,7 +151,7 @@ Public Class CtrlWinClass
     Public CommandHue As Single
     Public LastAssignedSwitchStatus As Byte
     Public MinimumSamplingIntervalInSeconds As Double
-    Public SamplingType As BRISATIXConst.SamplingTypes
+    Public SamplingType As ECTConst.SamplingTypes
     Public CalibrationArray_Reset_Layout As Boolean
     Public CalibrationArray_First_Run As Boolean
     Public GridIsVisible As Boolean
@@ -491,7 +491,7 @@ Public Class CtrlWinClass
 
         ' Only Continuous and Custom sampling count as continuous reading. Any other sampling type
         ' turns it off.
-        LetturaContinua = (SamplingType = BRISATIXConst.SamplingTypes.Continuous Or SamplingType = BRISATIXConst.SamplingTypes.Custom)
+        LetturaContinua = (SamplingType = ECTConst.SamplingTypes.Continuous Or SamplingType = ECTConst.SamplingTypes.Custom)
 
     End Sub
 

@@ -5,7 +5,7 @@ Imports System.Text
 Imports System.Windows.Forms
 Imports CalneZa
 Imports CalneZa.CommonModuleAC
-Imports DevComponents.DotNetBar2, DorroLio
+Imports DevComponents.DotNetBar2
 
 Partial Public Class Programming
     Implements IDisposable
@@ -68,7 +68,7 @@ Partial Public Class Programming
     Private _languageCode As String
     Private ErrorCode As Integer
     Private _communication As SyneBex
-    Private _remotableInterface As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface
+    Private _remotableInterface As RemotableInterfaceLib.RemoteDeviceManagementInterface
     Private _windowState As FormWindowState
     Public Const PACCHETTI_IN_1_WRITEFILE As Short = 200
     Public extern_ErroreCanUsb As Boolean
@@ -126,7 +126,7 @@ Partial Public Class Programming
     ''' Only stores the shared objects and fills the device name list. No device or file is
     ''' touched here.
     ''' </summary>
-    Public Sub New(ByVal applicationid As String, ByVal In_ApplicationMenu As System.Data.DataSet, ByVal In_CommonMenu As System.Data.DataSet, ByVal In_LinguaSel As String, ByVal in_ECTCommObj As SyneBex, ByVal in_ECTDevicesXMLClassObj As EvmeLor, ByVal in_MyRemotableInterface As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface)
+    Public Sub New(ByVal applicationid As String, ByVal In_ApplicationMenu As System.Data.DataSet, ByVal In_CommonMenu As System.Data.DataSet, ByVal In_LinguaSel As String, ByVal in_ECTCommObj As SyneBex, ByVal in_ECTDevicesXMLClassObj As EvmeLor, ByVal in_MyRemotableInterface As RemotableInterfaceLib.RemoteDeviceManagementInterface)
         _isInitialized = False
         _communication = in_ECTCommObj
         _remotableInterface = in_MyRemotableInterface
@@ -149,7 +149,7 @@ Partial Public Class Programming
     'aggiunta procedura che viene lanciata quando programmo da linea di comando
     'il file binario
     '-----------------------------------------------
-    Public Function OmniProgram(owner As Form, MyRemotableInterface As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface,
+    Public Function OmniProgram(owner As Form, MyRemotableInterface As RemotableInterfaceLib.RemoteDeviceManagementInterface,
                                   ByVal DaLineaDiComando As Boolean,
                                   ByVal NomeCompletoFileBinario As String, ByVal BINGEN_ContenutoFileBinario As String, ByVal BINGEN_SizeFileBinario As UInt32, ByVal BINGEN_LogicalUnitFileBinario As String, ByVal BINGEN_Filler As Byte,
                                   ByVal NomeCompletoFileTabella As String, ByVal TipologiaCalibrazione As Integer, ByVal IndiceCalibrazioneTarget0Based As Integer, ByVal NomeCompletoFileDeviceTarget As String, ByVal NomeCompletoFileDeviceAux As String, ByVal CodiceInterfacciaCan As Integer,
@@ -175,7 +175,7 @@ Partial Public Class Programming
     ''' the device memory map. Returns 0 on success and 1 otherwise. Some paths can also return
     ''' the result of the launched program.
     ''' </summary>
-    Public Function OmniBinary(owner As Form, MyRemotableInterface As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface,
+    Public Function OmniBinary(owner As Form, MyRemotableInterface As RemotableInterfaceLib.RemoteDeviceManagementInterface,
                                   ByVal DaLineaDiComando As Boolean,
                                   ByVal NomeCompletoFileBinario As String, ByVal BINGEN_ContenutoFileBinario As String, ByVal BINGEN_SizeFileBinario As UInt32, ByVal BINGEN_LogicalUnitFileBinario As String, ByVal BINGEN_filler As Byte,
                                    ByVal NomeCompletoFileCalibrazione As String, ByVal NomeCompletoFileDeviceTarget As String, ByVal NomeCompletoFileDeviceAux As String, ByVal CodiceInterfacciaCan As Integer,

@@ -33,7 +33,7 @@ Partial Public Class Programming
     ''' otherwise; on the external-programmer paths it is whatever LanciaPseudoProgrammerOAltro
     ''' returns.
     ''' </summary>
-    Public Function OmniCalibration(owner As Form, MyRemotableInterface As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface, ByVal DaLineaDiComando As Boolean, ByVal NomeCompletoFileCalibrazione As String, ByVal CategoriaCalibrazione As Integer, ByVal IndiceCalibrazioneTarget0Based As Integer, ByVal NomeCompletoFileDeviceTarget As String, ByVal NomeCompletoFileDeviceAux As String, ByVal CodiceInterfacciaCan As Integer, ByVal PROGRAMMER_ID As Integer, ByVal ForcedIP As String, ByVal SerialeECU As String, ByVal CRP_output_is_ignored As Integer, ByVal istruzioni() As Instruction, ByVal enviro() As CommonModuleAC.KeyValue, ByRef TestIdDeviceModificato As Boolean, ByRef NuovoValoreTestIddevice As Boolean) As Integer
+    Public Function OmniCalibration(owner As Form, MyRemotableInterface As RemotableInterfaceLib.RemoteDeviceManagementInterface, ByVal DaLineaDiComando As Boolean, ByVal NomeCompletoFileCalibrazione As String, ByVal CategoriaCalibrazione As Integer, ByVal IndiceCalibrazioneTarget0Based As Integer, ByVal NomeCompletoFileDeviceTarget As String, ByVal NomeCompletoFileDeviceAux As String, ByVal CodiceInterfacciaCan As Integer, ByVal PROGRAMMER_ID As Integer, ByVal ForcedIP As String, ByVal SerialeECU As String, ByVal CRP_output_is_ignored As Integer, ByVal istruzioni() As Instruction, ByVal enviro() As CommonModuleAC.KeyValue, ByRef TestIdDeviceModificato As Boolean, ByRef NuovoValoreTestIddevice As Boolean) As Integer
 
 
         Dim UpLoadOkFull As Integer

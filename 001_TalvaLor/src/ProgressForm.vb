@@ -1,8 +1,8 @@
 ''' <summary>
 ''' The progress window of a programming job: two titles, a status text, a progress bar and the bit rate of the
-''' line. Esc asks the job to stop; the job reads and clears AbortRequested (InterruzioneRichiesta).
+''' line. Esc asks the job to stop; the job reads and clears AbortRequested (InterruzioneDaUtente).
 ''' </summary>
-Public Class ProgressWindow
+Public Class ProgressForm
     Inherits Form
 
     Public ReadOnly Title1 As New Label With {.Dock = DockStyle.Top}
@@ -12,7 +12,7 @@ Public Class ProgressWindow
     Public ReadOnly BitRateLabel As New Label With {.Dock = DockStyle.Bottom}
     Public Property AbortRequested As Boolean
 
-    Public Property InterruzioneRichiesta As Boolean
+    Public Property InterruzioneDaUtente As Boolean
         Get
             Return AbortRequested
         End Get
@@ -25,7 +25,7 @@ Public Class ProgressWindow
         ClientSize = New Size(420, 140)
         StartPosition = FormStartPosition.CenterScreen
         KeyPreview = True
-        Name = "ProgressWindow"
+        Name = "ProgressForm"
         Controls.Add(TestoStato)
         Controls.Add(Title2)
         Controls.Add(Title1)

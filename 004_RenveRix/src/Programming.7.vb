@@ -14,6 +14,14 @@ Partial Public Class Programming
 #Region "Private Programming Variable ------------------------------------------------------------------------------------------------------------------"
 #End Region
 
+#Region " Programming Messages Indexes"
+    Public Const Messaggio_TrasmissioneOk_Index As Int32 = 10
+    Public Const Messaggio_ErroreApplicazione_Index As Int32 = 23
+    Public Const Messaggio_AttesaAccensione_Index As Int32 = 31
+    Public Const Messaggio_TempoRimastoAlloSpegnimento_Index As Int32 = 32
+    Public Const Messaggio_DeviceSpento_Index As Int32 = 33
+
+#End Region
 
     Public Function SendMapFromPCToECU(owner As Form, NomeFileBinario As String, DeviceName As String, IndirizzoAssolutoInizioTabSelezionata As AddressS, LunghezzaMassimaTabella As Long, IndirizzoAssolutoWw As AddressS, Pagesize As Integer, Intervalloms As Double, PausaFLAG As Boolean, CpVersion As Integer, programmer_id As Int32) As Boolean
 
@@ -305,7 +313,7 @@ salta:
 
     End Function
     Public Function ScritturaMemoriaAPagine(ProgramInterfaceCalibrationObject As BarForm, devicename As String, IndirizzoInizioCalibrazione As ULong, IndirizzoAssolutoInizioArea As ULong, Lent As ULong,
-                                                                         tabletosend() As Byte, Pausaflag As Boolean, PausaMilli As Double, PageSize As Int32, MemoryName As String, ByRef errcount As Int32, ByRef errore As Int16, Optional ByRef ChangedBufferInfo() As CalneZa.EvneZa.ModifiedByteInfo = Nothing, Optional ByVal ChangedBufferInfoOffset As Integer = 0) As Boolean
+                                                                         tabletosend() As Byte, Pausaflag As Boolean, PausaMilli As Double, PageSize As Int32, MemoryName As String, ByRef errcount As Int32, ByRef errore As Int16, Optional ByRef ChangedBufferInfo() As EvneZa.ModifiedByteInfo = Nothing, Optional ByVal ChangedBufferInfoOffset As Integer = 0) As Boolean
 
         Dim J1 As Int32
 

@@ -3,6 +3,10 @@ Imports CalneZa
 Partial Public Class Programming
     Implements IDisposable
 
+    Public Delegate Sub freedEventHandler()
+
+    Private Declare Ansi Function PostMessageA Lib "user32" (ByVal hwnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As IntPtr
+
     Public Sub reset_ECU_euro12_type(ByVal owner As Form, ByVal DaLineaDiComando As Boolean, ByVal NomeCompletoDeviceTarget As String, ByVal general_data As DataSet, ByVal DeviceIsEncrypted As Boolean)
 
         'Response

@@ -1,8 +1,8 @@
-Imports TalvaLor.BaseCommunicationClass
+Imports RenveRix.BaseCommunicationClass
 Imports CalneZa
 Imports CalneZa.FileModule
 Imports ELVENODbModule
-Imports TalvaLor.SyneBex
+Imports RenveRix.SyneBex
 
 Partial Public Class Programming
     Implements IDisposable
