@@ -9,6 +9,7 @@
 #include <stdio.h>
 #include <stdlib.h>
 #include <string.h>
+#include "unixpath.h"
 
 static const char *names[] = {"AppId", "ProtocolType", "KernelId", "BitRateKernel", "FrameDelay", "FlashCodeSize",
                               "FlashCodeStart", "SerialNumberStart", "SerialNumberEnd", "AskBaseCANIdApplication",
@@ -26,9 +27,10 @@ static short generate(int count, const int *par, const char *ecuInfo, const char
     int i, size = par[5];
     long n;
     unsigned char *data;
+    char p1[4096], p2[4096];
     FILE *in, *out;
     if (size <= 0) return 3;
-    in = fopen(fileIn, "rb");
+    in = fopen(unix_path(fileIn, p1, sizeof p1), "rb");
     if (!in) return 1;
     data = malloc(size + 1);
     if (!data) { fclose(in); return 3; }
@@ -36,7 +38,7 @@ static short generate(int count, const int *par, const char *ecuInfo, const char
     n = (long)fread(data, 1, size + 1, in);
     fclose(in);
     if (n > size) { free(data); return 3; }
-    out = fopen(fileOut, "wb");
+    out = fopen(unix_path(fileOut, p2, sizeof p2), "wb");
     if (!out) { free(data); return 2; }
     fprintf(out, "HDR1\r\n");
     for (i = 0; i < count && i < 16; i++) fprintf(out, "%s=%d\r\n", names[i], par[i]);

@@ -3,6 +3,7 @@
  * records; each data record holds up to 16 bytes. */
 #include <stdio.h>
 #include <string.h>
+#include "unixpath.h"
 
 static const char *messages[] = {"", "Cannot open the binary file", "Cannot create the S-record file",
                                  "Address size must be 2, 3 or 4 bytes", "Data do not fit the address space"};
@@ -21,14 +22,16 @@ static void record(FILE *out, char type, int addrSize, unsigned int address, con
 
 int data2s19_bin2SRecord(const char *binFile, const char *srecFile, unsigned int addrSize, unsigned int startAddress, unsigned int unused1, unsigned int unused2) {
     unsigned char data[16];
+    char p1[4096], p2[4096];
     unsigned long long address = startAddress, limit;
     size_t n;
     FILE *in, *out;
     (void)unused1; (void)unused2;
     if (addrSize < 2 || addrSize > 4) return 3;
     limit = 1ULL << (8 * addrSize);
-    in = fopen(binFile, "rb");
+    in = fopen(unix_path(binFile, p1, sizeof p1), "rb");
     if (!in) return 1;
+    srecFile = unix_path(srecFile, p2, sizeof p2);
     out = fopen(srecFile, "wb");
     if (!out) { fclose(in); return 2; }
     record(out, '0', 2, 0, (const unsigned char *)"bin", 3);

@@ -6,6 +6,7 @@
 #include <stdlib.h>
 #include <string.h>
 #include <time.h>
+#include "unixpath.h"
 
 static unsigned int key;
 
@@ -29,7 +30,8 @@ static int read_header(FILE *f, unsigned int *size) {
 }
 
 int getReadFileBufferSize(const char *filename, unsigned int *size) {
-    FILE *f = fopen(filename, "rb");
+    char p[4096];
+    FILE *f = fopen(unix_path(filename, p, sizeof p), "rb");
     int r;
     *size = 0;
     if (!f) return 1;
@@ -40,7 +42,8 @@ int getReadFileBufferSize(const char *filename, unsigned int *size) {
 
 int readFile(const char *filename, unsigned char *buffer, unsigned int *size) {
     unsigned int n;
-    FILE *f = fopen(filename, "rb");
+    char p[4096];
+    FILE *f = fopen(unix_path(filename, p, sizeof p), "rb");
     int r;
     if (!f) return 1;
     r = read_header(f, &n);
@@ -56,7 +59,8 @@ int readFile(const char *filename, unsigned char *buffer, unsigned int *size) {
 int writeFile(const char *filename, const unsigned char *buffer, unsigned int size) {
     unsigned char h[8] = {'E', 'F', 'C', '1', size & 0xFF, (size >> 8) & 0xFF, (size >> 16) & 0xFF, size >> 24};
     unsigned char *data = malloc(size ? size : 1);
-    FILE *f = fopen(filename, "wb");
+    char p[4096];
+    FILE *f = fopen(unix_path(filename, p, sizeof p), "wb");
     int ok;
     if (!f || !data) { if (f) fclose(f); free(data); return 1; }
     memcpy(data, buffer, size);

@@ -14,6 +14,7 @@
 #include <sys/time.h>
 #include <time.h>
 #include <unistd.h>
+#include "unixpath.h"
 
 void *LoadLibraryA(const char *name) {
     Dl_info self;
@@ -63,13 +64,14 @@ void GetLocalTime(SYSTEMTIME *st) {
  * for the file alone: a lock another process holds makes the open fail, as on Windows. */
 int64_t CreateFileA(const char *fileName, int64_t access, int64_t shareMode, int64_t security, int64_t disposition, int64_t flags, int64_t templ) {
     int mode = (access & 0x40000000) ? ((access & 0x80000000) ? O_RDWR : O_WRONLY) : O_RDONLY;
+    char p[4096];
     int fd;
     (void)security; (void)flags; (void)templ;
     if (disposition == 1) mode |= O_CREAT | O_EXCL;          /* CREATE_NEW */
     else if (disposition == 2) mode |= O_CREAT | O_TRUNC;    /* CREATE_ALWAYS */
     else if (disposition == 4) mode |= O_CREAT;              /* OPEN_ALWAYS */
     else if (disposition == 5) mode |= O_TRUNC;              /* TRUNCATE_EXISTING */
-    fd = open(fileName, mode, 0666);
+    fd = open(unix_path(fileName, p, sizeof p), mode, 0666);
     if (fd >= 0 && shareMode == 0 && lockf(fd, (mode & O_ACCMODE) == O_RDONLY ? F_TEST : F_TLOCK, 0) != 0) {
         close(fd);
         fd = -1;

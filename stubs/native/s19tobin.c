@@ -5,6 +5,7 @@
 #include <stdio.h>
 #include <stdlib.h>
 #include <string.h>
+#include "unixpath.h"
 
 static const char *messages[] = {"", "Cannot open the S-record file", "Bad S-record line",
                                  "Cannot create the binary file", "Empty or wrong address range"};
@@ -59,7 +60,8 @@ static void place(unsigned int a, int v, void *ctx) {
 
 int s19tobin_doConversionEB(const char *srecFile, const char *binFile, unsigned char fill, unsigned int *startAddress, unsigned int *endAddress) {
     range r = {*startAddress, *endAddress, 0, NULL};
-    FILE *in = fopen(srecFile, "r"), *out;
+    char p1[4096], p2[4096];
+    FILE *in = fopen(unix_path(srecFile, p1, sizeof p1), "r"), *out;
     int err;
     size_t size;
     if (!in) return 1;
@@ -75,7 +77,7 @@ int s19tobin_doConversionEB(const char *srecFile, const char *binFile, unsigned 
     err = scan(in, place, &r);
     fclose(in);
     if (!err) {
-        out = fopen(binFile, "wb");
+        out = fopen(unix_path(binFile, p2, sizeof p2), "wb");
         if (!out) err = 3;
         else {
             if (fwrite(r.image, 1, size, out) != size) err = 3;
