@@ -24,7 +24,7 @@ Partial Class CompressionForm
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.ArchiveLabel = New System.Windows.Forms.Label()
-        Me.FileList = New System.Windows.Forms.ListBox()
+        Me.ArchiveEntries = New System.Windows.Forms.ListBox()
         Me.OK_Button = New System.Windows.Forms.Button()
         Me.SuspendLayout()
         '
@@ -38,11 +38,11 @@ Partial Class CompressionForm
         '
         'FileList
         '
-        Me.FileList.HorizontalScrollbar = True
-        Me.FileList.Location = New System.Drawing.Point(12, 32)
-        Me.FileList.Name = "FileList"
-        Me.FileList.Size = New System.Drawing.Size(460, 186)
-        Me.FileList.TabIndex = 1
+        Me.ArchiveEntries.HorizontalScrollbar = True
+        Me.ArchiveEntries.Location = New System.Drawing.Point(12, 32)
+        Me.ArchiveEntries.Name = "ArchiveEntries"
+        Me.ArchiveEntries.Size = New System.Drawing.Size(460, 186)
+        Me.ArchiveEntries.TabIndex = 1
         '
         'OK_Button
         '
@@ -60,7 +60,7 @@ Partial Class CompressionForm
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(484, 261)
         Me.Controls.Add(Me.ArchiveLabel)
-        Me.Controls.Add(Me.FileList)
+        Me.Controls.Add(Me.ArchiveEntries)
         Me.Controls.Add(Me.OK_Button)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.MaximizeBox = False
@@ -72,7 +72,7 @@ Partial Class CompressionForm
 
     End Sub
     Friend WithEvents ArchiveLabel As System.Windows.Forms.Label
-    Friend WithEvents FileList As System.Windows.Forms.ListBox
+    Friend WithEvents ArchiveEntries As System.Windows.Forms.ListBox
     Friend WithEvents OK_Button As System.Windows.Forms.Button
 End Class
 End Namespace

@@ -39,7 +39,7 @@ Public Class CompressionForm
                     Dim entryName As String = Path.GetFileName(fullName)
                     If fullName.StartsWith(baseDir & Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase) Then entryName = fullName.Substring(baseDir.Length + 1)
                     archive.CreateEntryFromFile(fullName, entryName.Replace("\"c, "/"c))
-                    FileList.Items.Add(entryName)
+                    ArchiveEntries.Items.Add(entryName)
                 Next
             End Using
             RaiseEvent RegistraPercorsoFileAggiuntivi(Path.GetDirectoryName(archiveFile), extraFilesPath)
@@ -55,7 +55,7 @@ Public Class CompressionForm
                     End If
                     Directory.CreateDirectory(Path.GetDirectoryName(target))
                     entry.ExtractToFile(target, True)
-                    FileList.Items.Add(entry.FullName)
+                    ArchiveEntries.Items.Add(entry.FullName)
                 Next
             End Using
         End If

@@ -35,27 +35,27 @@ Namespace ECTMainMenu
                     Select Case m.WParam.ToInt32
                         Case CalneZa.MessageModule.Message_Group.MSGGRP_CALIB_EDITOR
                             'send a ECTN_NOTIFY to calibration editor
-                            x = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(, "ELVENO_ECTDN_CALIBRATION_MSG_MANAGER")
+                            x = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_CALIBRATION_MSG_MANAGER")
                             If x.ToInt32 <> 0 Then
                                 Call CalneZa.MessageModule.SuperSendMessage(x, CalneZa.CommonModuleAC.WM_ECTDN_NOTIFY, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU)
                             End If
                         Case CalneZa.MessageModule.Message_Group.MSGGRP_DISPLAY 'displays
-                            x = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(, "ELVENO_ECTDN_DISPLAY_MSG_MANAGER")
+                            x = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_DISPLAY_MSG_MANAGER")
                             If x.ToInt32 <> 0 Then
                                 Call CalneZa.MessageModule.SuperSendMessage(x, CalneZa.CommonModuleAC.WM_ECTDN_NOTIFY, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU)
                             End If
                         Case CalneZa.MessageModule.Message_Group.MSGGRP_ASAP
-                            x = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(, "ELVENO_ECTDN_ASAP3_MSG_MANAGER")
+                            x = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_ASAP3_MSG_MANAGER")
                             If x.ToInt32 <> 0 Then
                                 Call CalneZa.MessageModule.SuperSendMessage(x, CalneZa.CommonModuleAC.WM_ECTDN_NOTIFY, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU)
                             End If
                         Case CalneZa.MessageModule.Message_Group.MSGGRP_DEVEDIT
-                            x = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(, "ELVENO_ECTDN_DEVICEEDITOR_MSG_MANAGER")
+                            x = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_DEVICEEDITOR_MSG_MANAGER")
                             If x.ToInt32 <> 0 Then
                                 Call CalneZa.MessageModule.SuperSendMessage(x, CalneZa.CommonModuleAC.WM_ECTDN_NOTIFY, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU)
                             End If
                         Case CalneZa.MessageModule.Message_Group.MSGGRP_PROGRAMMER
-                            x = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(, "ELVENO_ECTDN_PROGRAMMER_MSG_MANAGER")
+                            x = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_PROGRAMMER_MSG_MANAGER")
                             If x.ToInt32 <> 0 Then
                                 Call CalneZa.MessageModule.SuperSendMessage(x, CalneZa.CommonModuleAC.WM_ECTDN_NOTIFY, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU, CalneZa.MessageModule.Message_Group.MSGGRP_ECTMAINMENU)
                             End If

@@ -34,7 +34,7 @@ Namespace PowerAndWindowMessaging
 
             Dim DatiCalibrazione As EvneZa.PassaggioDatiEditazioneCalibrazione
 
-            DatiCalibrazione = e.DatiEditazione
+            DatiCalibrazione = e.EditData
 
 
             Dim MsgWindow As System.IntPtr
@@ -104,7 +104,7 @@ Namespace PowerAndWindowMessaging
             Dim DatiCalibrazione As EvneZa.PassaggioDatiEditazioneCalibrazione
             Dim MsgWindow As System.IntPtr
 
-            DatiCalibrazione = e.DatiEditazione
+            DatiCalibrazione = e.EditData
 
             Try
 

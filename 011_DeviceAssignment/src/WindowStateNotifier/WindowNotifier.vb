@@ -36,6 +36,10 @@ Namespace WindowStateNotifier
 
         Public LastStatusText As String
 
+        Public CalibrationEditorWindowState As Integer
+
+        Public ASServiceWindowState As Integer
+
 
         ''' <summary>
         ''' Only these five titles receive WM_ECTDN_NOTIFY_REQUEST. The ASAP3 manager and the

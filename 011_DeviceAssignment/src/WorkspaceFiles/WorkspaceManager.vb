@@ -123,7 +123,7 @@ Module WorkspaceManager
                             ' in single quotes.
                             If ProfileModule.SelectUserProfile(Profile) = False Then
                                 If bNoMsgBox = False Then
-                                    CalneZa.Gestione_MsgBox(MainMenuForm, My.Application.Info.Title, LanguageHelper.MainMenuData, LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 17, "'" & Profile & "'")
+                                    CalneZa.Gestione_MsgBox(MainMenuForm, My.Application.Info.Title, LanguageHelper.MainMenuData, LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 17, New String() {"'" & Profile & "'"})
                                 End If
                                 Exit Sub
                             End If
@@ -230,7 +230,7 @@ Module WorkspaceManager
                         ' Selecting the profile here changes the current user even if validation
                         ' then fails. Unlike the import, this message is always shown.
                         If ProfileModule.SelectUserProfile(Profile_) = False Then
-                            CalneZa.Gestione_MsgBox(MainMenuForm, My.Application.Info.Title, LanguageHelper.MainMenuData, LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 17, "'" & Profile_ & "'")
+                            CalneZa.Gestione_MsgBox(MainMenuForm, My.Application.Info.Title, LanguageHelper.MainMenuData, LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 17, New String() {"'" & Profile_ & "'"})
                             Return False
                         End If
 						ProfileModule.InitializeCurrentUser()
@@ -398,7 +398,7 @@ Module WorkspaceManager
 
 		' The calibration manager is found by window name. A zero handle means no export is
 		' requested from it.
-		Dim CalibrationManagerWindowHandle As IntPtr = GallaNor.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_CALIBRATION_MSG_MANAGER")
+		Dim CalibrationManagerWindowHandle As IntPtr = CalneZa.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_CALIBRATION_MSG_MANAGER")
 		Dim bDummy, bOldVersion As Boolean
 
 		Dim fileCalibration As String
