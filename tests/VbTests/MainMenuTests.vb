@@ -1,0 +1,170 @@
+Imports System.IO
+Imports CalneZa
+Imports DorroLio
+Imports EctMain
+Imports EctAppLauncher
+Imports ProfileManagement
+Imports WorkspaceFiles
+Imports Resources2
+Imports RemoteDeviceManagementInterface
+Imports Xunit
+
+' The main menu (011): its start as My.Application does it, once, in a data folder made like the
+' README's (the shipped data, registry Path ".", the folder current); then one test a job.
+Public Class MainMenuStart
+    Implements IDisposable
+
+    Public ReadOnly DataDir As String = Path.Combine(Path.GetTempPath(), "ect-mm-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly oldDir As String = Environment.CurrentDirectory
+    Private ReadOnly oldPath As Object = RegistryUtilityModule.GetJalriRiaSettingRegistryValue("Path", Nothing)
+
+    Public Sub New()
+        Dim source As String = Path.Combine(AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data")
+        For Each dir As String In Directory.GetDirectories(source, "*", SearchOption.AllDirectories)
+            If Path.GetFileName(dir) <> "User" Then Directory.CreateDirectory(dir.Replace(source, DataDir))
+        Next
+        For Each file As String In Directory.GetFiles(source, "*", SearchOption.AllDirectories)
+            If Not file.Contains(Path.DirectorySeparatorChar & "User" & Path.DirectorySeparatorChar) Then System.IO.File.Copy(file, file.Replace(source, DataDir))
+        Next
+        Process.Start("ln", "-s USER """ & Path.Combine(DataDir, "User") & """").WaitForExit()
+        Environment.CurrentDirectory = DataDir
+        RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", ".")
+        MainMenuStartup.GeneralSettings = New ECTGPSettings(Environment.SpecialFolder.ApplicationData, "ECTMainMenuTests")
+        LanguageHelper.MainMenuData = New DataSet
+        LanguageHelper.CommonMenuData = New DataSet
+        EvneZa.CaricaFileMenu("ECTMainMenu", LanguageHelper.MainMenuData)
+        EvneZa.CaricaFileMenu("MelsaVik", LanguageHelper.CommonMenuData)
+        RemotingHost.RemotingServerModule.StartRemotingServer()
+        Call New RemoteDeviceManagementStartStop.RemoteDeviceManagementStartStopClass().InitRemoting(MainMenuStartup.RemoteDeviceManager)
+        MainMenuStartup.SharedData = New EvmeLor
+        ProfileModule.LoadProfileTable()
+        ToolLauncher.EnableAllTools()
+        ToolLauncher.LoadLanguageSetting()
+        ProfileModule.InitializeCurrentUser()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Environment.CurrentDirectory = oldDir
+        If oldPath IsNot Nothing Then RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", oldPath)
+        Directory.Delete(DataDir, True)
+    End Sub
+
+    ''' <summary>
+    ''' Answers the next input box with text, or the next message box with Yes, from the
+    ''' window loop the dialog runs.
+    ''' </summary>
+    Public Shared Sub AnswerNextDialog(ByVal text As String)
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms
+                                       If f.GetType().Name = "frmCustomInputBox" Then
+                                           timer.Stop()
+                                           Dim box As Object = f
+                                           box.Testo.Text = text
+                                           f.AcceptButton.PerformClick()
+                                           Exit For
+                                       ElseIf f.Modal AndAlso text = "Yes" Then
+                                           timer.Stop()
+                                           f.DialogResult = DialogResult.Yes
+                                           Exit For
+                                       End If
+                                   Next
+                               End Sub
+        timer.Start()
+    End Sub
+End Class
+
+<CollectionDefinition("MainMenu", DisableParallelization:=True)>
+Public Class MainMenuCollection
+    Implements ICollectionFixture(Of MainMenuStart)
+End Class
+
+<Collection("MainMenu")>
+Public Class MainMenuTests
+
+    Private ReadOnly start As MainMenuStart
+
+    Public Sub New(ByVal start As MainMenuStart)
+        Me.start = start
+    End Sub
+
+    Private Function ProfileDir(ByVal name As String) As String
+        Return Path.Combine(start.DataDir, "USER", name & ".USR")
+    End Function
+
+    <Fact>
+    Public Sub AProfileIsCreatedDuplicatedRenamedAndDeleted()
+        Dim profiles As New ProfileSelection.ProfileSelectionForm
+        profiles.CreateProfile("TESTA")
+        Assert.True(File.Exists(Path.Combine(ProfileDir("TESTA"), "TESTA.PDBX")))
+        Assert.Equal("TESTA", MainMenuStartup.CurrentProfileName)
+
+        profiles = New ProfileSelection.ProfileSelectionForm
+        profiles.ListaNomi.Text = "TESTA"
+        MainMenuStart.AnswerNextDialog("TESTB")
+        profiles.DuplicateProfileFolder(profiles, profiles.ListaNomi)
+        Assert.True(File.Exists(Path.Combine(ProfileDir("TESTB"), "TESTA.PDBX")))
+
+        profiles.ListaNomi.Text = "TESTB"
+        MainMenuStart.AnswerNextDialog("TESTC")
+        profiles.RenameProfileFolder(profiles, profiles.ListaNomi)
+        Assert.False(Directory.Exists(ProfileDir("TESTB")))
+        Assert.True(Directory.Exists(ProfileDir("TESTC")))
+
+        profiles.ListaNomi.Text = "TESTC"
+        MainMenuStart.AnswerNextDialog("Yes")
+        profiles.DeleteProfileFolder(profiles, profiles.ListaNomi)
+        Assert.False(Directory.Exists(ProfileDir("TESTC")))
+        ' The profile in use is not deleted.
+        profiles.ListaNomi.Text = "TESTA"
+        MainMenuStart.AnswerNextDialog("Yes")
+        profiles.DeleteProfileFolder(profiles, profiles.ListaNomi)
+        Assert.True(Directory.Exists(ProfileDir("TESTA")))
+    End Sub
+
+    <Fact>
+    Public Sub SettingsAreSavedAndReadBack()
+        Dim settings As New ECTMainMenu.Settings
+        settings.Show()
+        settings.UseXMLServer.Checked = True
+        settings.PowerOffIfELVENOLoggerIsInContinuousModeAndPCIsOnBattery.Checked = True
+        settings.OK_Button.PerformClick()
+        ' The start reads the power-off choice under the key the dialog saves it.
+        Assert.True(WindowStateNotifier.WindowNotifier.IsNotifyPending)
+        Assert.True(MainMenuStartup.RemoteDeviceManager.ServerEnable)
+        settings = New ECTMainMenu.Settings
+        settings.Show()
+        Assert.True(settings.UseXMLServer.Checked)
+        Assert.True(settings.PowerOffIfELVENOLoggerIsInContinuousModeAndPCIsOnBattery.Checked)
+        settings.Close()
+    End Sub
+
+    <Fact>
+    Public Sub AWorkspaceIsSavedAndValidated()
+        Dim file As String = Path.Combine(start.DataDir, "Workspace", "W1.XML")
+        WorkspaceManager.WriteWorkspace(file)
+        Assert.True(System.IO.File.Exists(file))
+        Assert.True(WorkspaceManager.ValidateWorkspaceFile(file))
+        ' A workspace of a profile that is not there does not validate.
+        System.IO.File.WriteAllText(file, System.IO.File.ReadAllText(file).Replace(">" & MainMenuStartup.CurrentProfileName & "<", ">NOSUCHPROFILE<"))
+        MainMenuStart.AnswerNextDialog("Yes")
+        Assert.False(WorkspaceManager.ValidateWorkspaceFile(file))
+    End Sub
+
+    <Fact>
+    Public Sub TheDeviceDatabaseServerAnswersOverIpc()
+        Dim server As IRemoteDeviceManagementInterface = DirectCast(Activator.GetObject(GetType(IRemoteDeviceManagementInterface), "ipc://EFIECTIPCPort/EFIECTXMLServer"), IRemoteDeviceManagementInterface)
+        Assert.Equal(New RemoteDeviceManagementTypeLib.RemoteDeviceManagementTypeLibClass().Version(), server.Version())
+        Assert.Equal(server.Version(), MainMenuStartup.RemoteDeviceManager.Version())
+    End Sub
+
+    <Fact>
+    Public Sub TheLauncherRefusesAToolWhoseExeIsMissing()
+        ' The data folder holds no Bin\MelriZa.exe: the entry is disabled and nothing is marked running.
+        MainMenuStartup.IsExtendedLogging = False
+        ToolLauncher.LaunchDisplays("")
+        Assert.False(MainMenuStartup.IsExtendedLogging)
+        Assert.False(ToolLauncher.IsToolEnabled(3))
+    End Sub
+
+End Class
