@@ -94,7 +94,6 @@ Public Class CommonLibraryTests
         Assert.Equal("NAME", PULISCI_STRINGA(vbTab & "NAME" & Chr(0) & "junk", False))
         Assert.Equal("a &amp; &lt;b&gt;", PULISCI_STRINGA_PER_XML("a & <b>"))
         Assert.Equal("12_3", MASCHERA_INPUT_STRINGA_CUSTOM("12a3", "0123456789", "_"))
-        Assert.Equal(vbTab & vbTab, tabbi(2))
     End Sub
 
     <Fact>

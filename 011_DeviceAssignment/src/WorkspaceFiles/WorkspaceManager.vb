@@ -398,7 +398,7 @@ Module WorkspaceManager
 
 		' The calibration manager is found by window name. A zero handle means no export is
 		' requested from it.
-		Dim CalibrationManagerWindowHandle As IntPtr = GallaNor.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_CALIBRATION_MSG_MANAGER")
+		Dim CalibrationManagerWindowHandle As IntPtr = CalneZa.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_CALIBRATION_MSG_MANAGER")
 		Dim bDummy, bOldVersion As Boolean
 
 		Dim fileCalibration As String
