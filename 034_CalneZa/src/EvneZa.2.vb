@@ -30,4 +30,31 @@ Partial Public Module EvneZa
         DTB_ELF_FLOAT = 3
     End Enum
 
+    ''' <summary>
+    ''' The same lookup, for callers that keep the scaling as a ScaleConverter.
+    ''' </summary>
+    Public Function GetScalingParameters(riga As DataRow, calibrationscalingtable As DataTable, scalingid As String, ByRef scaling As GallaNor.ScaleConverter) As Boolean
+        Dim g1, o1, g2, o2 As Double
+        If Not GetScalingParameters(riga, calibrationscalingtable, scalingid, g1, o1, g2, o2) Then Return False
+        scaling = New GallaNor.ScaleConverter(g1, o1, g2, o2)
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' MinMaxIngCalcolato for callers that hold the scaling as a ScaleConverter.
+    ''' </summary>
+    Public Sub MinMaxIngCalcolato(scaling As GallaNor.ScaleConverter, BytesIn As Integer, BitIn As Byte, Signed As Boolean, Floatvalue As Boolean, ByRef MinimoCalcolato As Double, ByRef MassimoCalcolato As Double, Optional ByRef ValoreBinarioMinimo As ULong = 0UL, Optional ByRef ValoreBinarioMassimo As ULong = 0UL)
+        MinMaxIngCalcolato(scaling.G1, scaling.O1, scaling.G2, scaling.O2, BytesIn, BitIn, Signed, Floatvalue, MinimoCalcolato, MassimoCalcolato, ValoreBinarioMinimo, ValoreBinarioMassimo)
+    End Sub
+
+    ''' <summary>
+    ''' GetFormulaScaling for callers that take the linear scaling back as a ScaleConverter.
+    ''' </summary>
+    Function GetFormulaScaling(formula As String, ListaVariabiliFormule As Dictionary(Of String, CalibrationValueStructureAndContent), NByteSingleValue As Integer, ByRef MinEdit As Double, ByRef maxedit As Double, ByRef scaling As GallaNor.ScaleConverter) As Boolean
+        Dim g1, o1, g2, o2 As Double
+        If Not GetFormulaScaling(formula, ListaVariabiliFormule, NByteSingleValue, False, MinEdit, maxedit, g1, o1, g2, o2) Then Return False
+        scaling = New GallaNor.ScaleConverter(g1, o1, g2, o2)
+        Return True
+    End Function
+
 End Module

@@ -158,11 +158,14 @@ Public Module FontModule
         Return New Font(bDescrizione, intsize, intStile, intUnit, bGDICharset, bVerticale)
     End Function
 
-    Public Function GetCustomFontSize() As Single
+    ''' <summary>
+    ''' The font size setting, times the screen or zoom multiplier that most callers pass.
+    ''' </summary>
+    Public Function GetCustomFontSize(Optional ByVal multiplier As Single = 1) As Single
         If CFontsize = 0 Then
             RecalcCustomFontSize()
         End If
-        Return CFontsize
+        Return CFontsize * multiplier
     End Function
     ''' <summary>
     ''' Stored and cached without the 7..11 limit. The limit is applied only when the value is next

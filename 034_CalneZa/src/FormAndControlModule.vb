@@ -2,7 +2,10 @@ Imports DevComponents.DotNetBar
 Imports ECTSCLibrary2
 Module FormAndControlModule
 
-    Sub SettaFontMenu(forma As Form, Optional BothDirections As Boolean = False)
+    ''' <summary>
+    ''' Menu fonts follow the font size setting; the scale two callers pass is not applied.
+    ''' </summary>
+    Sub SettaFontMenu(forma As Form, Optional BothDirections As Boolean = False, Optional scala As Single = 1)
         SettaFontControl(forma, BothDirections)
     End Sub
     ''' <summary>

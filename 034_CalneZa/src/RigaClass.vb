@@ -147,9 +147,10 @@ ByRef Massimo As Double)
     End Sub
 
     Public Function Clone() As Object Implements System.ICloneable.Clone
-        ' Every field is a value type or a string, so the clone is independent. It also copies the
-        ' cache flag and cached limits.
-        Return Me.MemberwiseClone()
+        ' The clone also copies the cache flag and cached limits; DtbScaling gets its own copy.
+        Dim copia As RigaClass = CType(Me.MemberwiseClone(), RigaClass)
+        If DtbScaling IsNot Nothing Then copia.DtbScaling = CType(DtbScaling.Clone(), GallaNor.ScaleConverter)
+        Return copia
     End Function
 
     ' Public implementation of Dispose pattern callable by consumers.

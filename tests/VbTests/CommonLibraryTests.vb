@@ -15,6 +15,9 @@ Public Class CommonLibraryTests
         ' Signed: 0xFF is -1, and -1 is written back as 0xFF.
         Assert.Equal(-40.5, sc.Bintoing_X(255, 1, True))
         Assert.Equal(255UL, sc.Ingtobin_X(-40.5, 1, True))
+        ' EvneZa does the same with the four factors, as the loaded rows hold them.
+        Assert.Equal(10.0, EvneZa.Bintoing_X(100, 0.5, -40, 0, 1, 1, False))
+        Assert.Equal(100UL, EvneZa.Ingtobin_X(10, 0.5, -40, 0, 1, 1, False))
     End Sub
 
     <Fact>

@@ -1,4 +1,7 @@
 Imports System.Math
+' Built in CalneZa because RigaClass hands rows' scalings out as ScaleConverter; the name stays
+' GallaNor.ScaleConverter, as its callers write it.
+Namespace Global.GallaNor
 #Region "ScaleConverter"
 Public Class ScaleConverter
     Implements ICloneable
@@ -688,3 +691,4 @@ Public Class ScaleConverter
 
 End Class
 #End Region
+End Namespace
