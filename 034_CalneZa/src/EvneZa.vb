@@ -1784,7 +1784,7 @@ Public Module EvneZa
     ''' Size" setting defaults to 9 (written back when missing), falls back to 9 when unreadable,
     ''' and is clamped to 7 … 11. frmMDI keeps its own caption and font.
     ''' </summary>
-    Public Function Carico_lingua_form(ApplicationMenu As DataSet, LinguaSel As String, controllo As Control, frmname As String, DoNotChangeFont As Boolean) As String
+    Public Function Carico_lingua_form(ApplicationMenu As DataSet, LinguaSel As String, controllo As Control, frmname As String, Optional DoNotChangeFont As Boolean = False) As String
         Dim trovato As Boolean
         Dim ctrl As Control
         Dim collezione As ControlsCollection
