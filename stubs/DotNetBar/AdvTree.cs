@@ -22,7 +22,18 @@ namespace DevComponents.AdvTree
         public bool SortingEnabled { get; set; }
         public ColumnWidth Width { get; } = new ColumnWidth();
         public int Index { get { return Owner == null ? -1 : Owner.IndexOf(this); } }
+        public int DisplayIndex { get; set; } = -1;
+        public System.Collections.IComparer SortComparer { get; set; }
+        public System.Collections.IComparer SortComparerReverse { get; set; }
         internal ColumnHeaderCollection Owner;
+    }
+    public class SortCellsEventArgs : EventArgs
+    {
+        public SortCellsEventArgs(ColumnHeader column, Cell cell1, Cell cell2) { ColumnHeader = column; Cell1 = cell1; Cell2 = cell2; }
+        public ColumnHeader ColumnHeader { get; }
+        public Cell Cell1 { get; }
+        public Cell Cell2 { get; }
+        public int Result { get; set; }
     }
     public class ColumnWidth { public int Absolute { get; set; } public int Relative { get; set; } public bool AutoSize { get; set; } }
 
@@ -30,6 +41,7 @@ namespace DevComponents.AdvTree
     {
         public ColumnHeader this[string name] { get { return this.FirstOrDefault(c => c.Name == name); } }
         public void AddRange(ColumnHeader[] columns) { foreach (var c in columns) Add(c); }
+        public event EventHandler<SortCellsEventArgs> SortCells;
         protected override void InsertItem(int index, ColumnHeader item) { item.Owner = this; base.InsertItem(index, item); }
     }
 

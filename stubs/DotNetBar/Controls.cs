@@ -14,7 +14,7 @@ namespace DevComponents.DotNetBar
         public eButtonColor ColorTable { get; set; }
         public eDotNetBarStyle Style { get; set; }
         public Color TextColor { get { return ForeColor; } set { ForeColor = value; } }
-        public eShortcut[] Shortcuts { get; set; }
+        public List<eShortcut> Shortcuts { get; } = new List<eShortcut>();
         public string Tooltip { get; set; }
         public eImagePosition ImagePosition { get; set; }
         public bool Checked { get; set; }
@@ -370,17 +370,15 @@ namespace DevComponents.DotNetBar
     }
 
     /// <summary>The close and menu boxes of a tab strip: plain settings.</summary>
-    public class SuperTabControlBox
+    public class SuperTabControlBox : BaseItem
     {
+        internal override ToolStripItem CreateToolItem() { return null; }
         public SuperTabControlBoxItem CloseBox { get; } = new SuperTabControlBoxItem();
         public SuperTabControlBoxItem MenuBox { get; } = new SuperTabControlBoxItem();
-        public string Name { get; set; }
-        public bool Visible { get; set; }
     }
-    public class SuperTabControlBoxItem
+    public class SuperTabControlBoxItem : BaseItem
     {
-        public string Name { get; set; }
-        public bool Visible { get; set; }
+        internal override ToolStripItem CreateToolItem() { return null; }
         public bool AutoHide { get; set; }
         public bool ShowTabsOnly { get; set; }
         public bool ShowImages { get; set; }

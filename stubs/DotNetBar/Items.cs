@@ -87,7 +87,7 @@ namespace DevComponents.DotNetBar
         public bool ThemeAware { get; set; }
         public bool CanCustomize { get; set; } = true;
         public bool Displayed { get { return ToolItem != null && ToolItem.Visible; } }
-        public bool Expanded { get; set; }
+        public virtual bool Expanded { get; set; }
         public eItemAlignment ItemAlignment { get; set; }
         public eDotNetBarStyle Style { get; set; }
         public string Category { get; set; }
@@ -122,7 +122,7 @@ namespace DevComponents.DotNetBar
         public string OptionGroup { get; set; }
         public eButtonStyle ButtonStyle { get; set; }
         public eImagePosition ImagePosition { get; set; }
-        public eShortcut[] Shortcuts { get; set; }
+        public List<eShortcut> Shortcuts { get; } = new List<eShortcut>();
         public Size ImageFixedSize { get; set; }
         public int SubItemsExpandWidth { get; set; }
         public bool AutoExpandOnClick { get; set; }
@@ -406,5 +406,75 @@ namespace DevComponents.DotNetBar
         }
         public Color SelectedColor { get; set; }
         public event EventHandler SelectedColorChanged;
+    }
+
+    public class RadialMenuItem : ButtonItem
+    {
+        public bool TextVisible { get; set; } = true;
+        public Size CircularMenuDiameter { get; set; }
+    }
+
+    /// <summary>Radial menu colours: plain settings.</summary>
+    public class RadialMenuColorTable
+    {
+        public Color RadialMenuItemDisabledForeground { get; set; }
+        public Color RadialMenuItemForeground { get; set; }
+        public Color RadialMenuItemMouseOverForeground { get; set; }
+        public Color RadialMenuBackground { get; set; }
+        public Color RadialMenuBorder { get; set; }
+        public Color RadialMenuButtonBackground { get; set; }
+        public Color RadialMenuButtonBorder { get; set; }
+        public Color RadialMenuExpandForeground { get; set; }
+        public Color RadialMenuInactiveBorder { get; set; }
+        public Color RadialMenuItemMouseOverBackground { get; set; }
+    }
+
+    /// <summary>Its sub items pop up as a context menu at MenuLocation while Expanded; Closed follows.</summary>
+    public class RadialMenuContainer : BaseItem
+    {
+        ContextMenuStrip strip;
+        internal override ToolStripItem CreateToolItem() { return null; }
+        public int Diameter { get; set; }
+        public Point MenuLocation { get; set; }
+        public Font Font { get; set; }
+        public RadialMenuColorTable Colors { get; } = new RadialMenuColorTable();
+        public event EventHandler Closed;
+        public override bool Expanded
+        {
+            get { return strip != null && strip.Visible; }
+            set
+            {
+                if (value == Expanded) return;
+                if (!value) { strip?.Close(); return; }
+                strip = new ContextMenuStrip();
+                if (Font != null) strip.Font = Font;
+                SubItemsCollection.Fill(strip.Items, SubItems);
+                strip.Closed += (s, e) => { var st = strip; strip = null; st.BeginInvoke((MethodInvoker)st.Dispose); Closed?.Invoke(this, EventArgs.Empty); };
+                strip.Show(MenuLocation);
+            }
+        }
+    }
+
+    /// <summary>A round menu button: a click pops its items up as a context menu.</summary>
+    public class RadialMenu : Control
+    {
+        readonly RadialMenuContainer container = new RadialMenuContainer();
+        public RadialMenu() { SetStyle(ControlStyles.ResizeRedraw, true); }
+        public SubItemsCollection Items { get { return container.SubItems; } }
+        public RadialMenuColorTable Colors { get { return container.Colors; } }
+        public string Symbol { get; set; }
+        public float SymbolSize { get; set; }
+        public int Diameter { get { return container.Diameter; } set { container.Diameter = value; } }
+        public Image Image { get; set; }
+        public bool IsOpen { get { return container.Expanded; } set { if (value) container.MenuLocation = PointToScreen(new Point(0, Height)); container.Expanded = value; } }
+        public event EventHandler MenuClosed { add { container.Closed += value; } remove { container.Closed -= value; } }
+        protected override void OnClick(EventArgs e) { base.OnClick(e); IsOpen = true; }
+        protected override void OnPaint(PaintEventArgs e)
+        {
+            base.OnPaint(e);
+            e.Graphics.SmoothingMode = System.Drawing.Drawing2D.SmoothingMode.AntiAlias;
+            using (var p = new Pen(ForeColor)) e.Graphics.DrawEllipse(p, 1, 1, Width - 3, Height - 3);
+            if (Image != null) e.Graphics.DrawImage(Image, (Width - Image.Width) / 2, (Height - Image.Height) / 2);
+        }
     }
 }

@@ -187,7 +187,7 @@ namespace DevComponents.DotNetBar
         public SuperTooltip() { }
         public SuperTooltip(IContainer container) : this() { container?.Add(this); }
         public bool Enabled { get { return tip.Active; } set { tip.Active = value; } }
-        public eTooltipColor DefaultTooltipSettings { get; set; }
+        public SuperTooltipInfo DefaultTooltipSettings { get; set; }
         public eTooltipColor DefaultFont { get; set; }
         public bool CheckTooltipPosition { get; set; }
         public int DelayTooltipHideDuration { get; set; }

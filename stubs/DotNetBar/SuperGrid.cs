@@ -45,7 +45,11 @@ namespace DevComponents.DotNetBar.SuperGrid
         internal void Touch() { SuperGrid?.MarkDirty(); }
     }
 
-    public class GridItemsCollection : CustomCollection<GridElement> { }
+    /// <summary>Rows of a panel or row; the indexer hands back the row.</summary>
+    public class GridItemsCollection : CustomCollection<GridElement>
+    {
+        public new GridRow this[int index] { get { return base[index] as GridRow; } set { base[index] = value; } }
+    }
 
     public abstract class GridContainer : GridElement
     {
@@ -207,6 +211,8 @@ namespace DevComponents.DotNetBar.SuperGrid
         }
         public GridRow(params object[] values) : this() { if (values != null) foreach (var v in values) Cells.Add(v as GridCell ?? new GridCell(v)); }
         public GridCellCollection Cells { get; }
+        public GridCell this[int index] { get { return Cells[index]; } }
+        public GridCell this[string name] { get { return Cells[name]; } }
         public CellVisualStyles CellStyles { get; } = new CellVisualStyles();
         public int RowHeight { get; set; }
         public bool ReadOnly { get; set; }
