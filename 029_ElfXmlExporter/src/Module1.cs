@@ -104,7 +104,7 @@ internal static class Program
                     }
 
                     TALDARIO.ELF.Consts.DWARF_ANALYSIS_RESULTCODE resultCode = TALDARIO.ELF.ELFReader.Load2(curvarname, out TALDARIO.ELF.IELF result);
-                    if (resultCode != TALDARIO.ELF.Consts.DWARF_ANALYSIS_RESULTCODE.SUCCESS)
+                    if (resultCode != TALDARIO.ELF.Consts.DWARF_ANALYSIS_RESULTCODE.Success)
                     {
                         Environment.ExitCode = (int)resultCode;
                         return;
@@ -130,7 +130,7 @@ internal static class Program
                         byte[] arr2 = Encoding.GetEncoding(1252).GetBytes(sofar2);
                         if (arr2.Length > headersize)
                         {
-                            resultCode = TALDARIO.ELF.Consts.DWARF_ANALYSIS_RESULTCODE.HEADER_TOO_LARGE;
+                            resultCode = TALDARIO.ELF.Consts.DWARF_ANALYSIS_RESULTCODE.HeaderTooLarge;
                         }
                         else
                         {
@@ -202,7 +202,7 @@ internal static class Program
 
                                     if (arr22.Length > maxsize - headersize)
                                     {
-                                        resultCode = TALDARIO.ELF.Consts.DWARF_ANALYSIS_RESULTCODE.BODY_TOO_LARGE;
+                                        resultCode = TALDARIO.ELF.Consts.DWARF_ANALYSIS_RESULTCODE.BodyTooLarge;
                                     }
                                     else
                                     {

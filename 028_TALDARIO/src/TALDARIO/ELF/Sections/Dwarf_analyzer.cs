@@ -494,7 +494,7 @@ public class Dwarf_analyzer
                 debug_loc_DwarfSection.Length = section.SectionSize;
             }
 
-            if (section.Name == ".debug")
+            if (section.Name == ".debug_frame")
             {
                 debug_frame_DwarfSection.Start = section.SectionOffset;
                 debug_frame_DwarfSection.Length = section.SectionSize;
