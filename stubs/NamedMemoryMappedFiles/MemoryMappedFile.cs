@@ -1,3 +1,4 @@
+// Stand-in: named memory-mapped files shared between processes, which Mono lacks.
 // Named memory-mapped files that another process can open, as the device manager (014) and
 // TALDARIOReader.exe (029) share the "_elfxml_<id>_" map. Mono keeps a named map inside the process
 // that makes it, so under Mono the name stands for a file of that name in the temp folder, which
