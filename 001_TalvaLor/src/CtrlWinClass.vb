@@ -6,12 +6,13 @@ Imports System.IO
 Imports System.Collections.Generic
 Imports System.Array
 Imports System.Enum
-Imports GallaNor.EvneZa
-Imports GallaNor.FileModule
-Imports GallaNor.RegistryUtilityModule
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.StringModule
+Imports CalneZa.EvneZa
+Imports CalneZa.FileModule
+Imports CalneZa.RegistryUtilityModule
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.StringModule
 Imports GallaNor
+Imports CalneZa
 Imports System.Text.RegularExpressions
 
 Public Class CtrlWinClass
@@ -97,7 +98,7 @@ Public Class CtrlWinClass
     Public CustomSliderManagement As Boolean = False
     Public SliderEnabled As Boolean = False
     Public SliderNonAutomaticDisabling As Boolean = False
-    Public SliderMaximumPercentageChange As Integer = BRISATIXConst.CONST_DEFAULT_maxchangesteppercentage
+    Public SliderMaximumPercentageChange As Integer = ECTConst.CONST_DEFAULT_maxchangesteppercentage
     Public SliderChangeInstantlyApplied As Boolean = False
     Public GaugeRequestedDivider As Integer = 0
     Public GaugeDelay As Double = 0.5
@@ -150,7 +151,7 @@ Public Class CtrlWinClass
     Public CommandHue As Single
     Public LastAssignedSwitchStatus As Byte
     Public MinimumSamplingIntervalInSeconds As Double
-    Public SamplingType As BRISATIXConst.SamplingTypes
+    Public SamplingType As ECTConst.SamplingTypes
     Public CalibrationArray_Reset_Layout As Boolean
     Public CalibrationArray_First_Run As Boolean
     Public GridIsVisible As Boolean
@@ -490,7 +491,7 @@ Public Class CtrlWinClass
 
         ' Only Continuous and Custom sampling count as continuous reading. Any other sampling type
         ' turns it off.
-        LetturaContinua = (SamplingType = BRISATIXConst.SamplingTypes.Continuous Or SamplingType = BRISATIXConst.SamplingTypes.Custom)
+        LetturaContinua = (SamplingType = ECTConst.SamplingTypes.Continuous Or SamplingType = ECTConst.SamplingTypes.Custom)
 
     End Sub
 

@@ -1,7 +1,7 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Public Class GallaDorForm
     Inherits System.Windows.Forms.UserControl
-    Private _recentFiles As ECTSCLibrary2.MruList
+    Private _recentFiles As CalneZa.MRU
     ''' <summary>
     ''' These constants stay fixed, while the same-named instance fields below start at 0 and must
     ''' be assigned separately.
@@ -18,7 +18,7 @@ Partial Public Class GallaDorForm
     ''' handlers from the old one and attaches them to the new one. Setting it to Nothing leaves no
     ''' handler attached.
     ''' </summary>
-    Private WithEvents MruList As GallaNor.MRU
+    Private WithEvents MruList As CalneZa.MRU
     ''' <summary>
     ''' Both indexes default to 0, which reads the same as the first record and first field before
     ''' anything is selected.

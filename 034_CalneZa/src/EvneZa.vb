@@ -1,6 +1,6 @@
 Option Strict Off
 Option Explicit On
-Imports SCLibrary2
+Imports ECTSCLibrary2
 
 Imports System.Math
 Public Module EvneZa
@@ -310,142 +310,8 @@ Public Module EvneZa
         Dim temp2 As String = New String(dati2.FullDeviceName).Trim
         Return temp1 = temp2 And dati1.CalibrationType = dati2.CalibrationType And dati1.CalibrationIndex1based = dati2.CalibrationIndex1based
     End Function
-    ''' <summary>
-    ''' Shows a localized input box. The prompt is row "INP&lt;ID&gt;" of the InputBox table in
-    ''' column Linguasel. The title is APPA_Title plus the MsgBox_Types text named by the prompt's
-    ''' TYPE; both stay empty when no row matches. The returned text is whatever the dialog last
-    ''' gave, even after a cancel.
-    ''' </summary>
-    Public Function Gestione_InputBox(owner As Form, APPA_Title As String, ApplicationMenu As DataSet, CommonMenu As DataSet, Linguasel As String, ID As Int16, Arg() As String, default_Renamed As String, goodkey As String, Optional ByRef CancelInout As Boolean = False, Optional ParolaMode As Boolean = False) As String
-        ' Function Gestione do inpubox according to class settings 
-        '
-        ' Revamped 7 Marzo 2018
-
-        Dim Titolo As String = ""
-        Dim MSGSTRING As String = ""
-        Dim TITLETYPE As String = ""
-        Dim RISULTATO As String = ""
-        Dim RISULTAtO2 As String = ""
-
-        Dim cancel As Boolean
-
-        Dim Rowz() As DataRow = ApplicationMenu.Tables("InputBox").Select("ID = '" & "INP" & Format(ID, "#0") & "'")
-        '-> vado a ricercare nella tabella che contiene i messaggi di testo il nome del messaggio di testo corrispondente all'ID passato all'inizio
-        'Rowz contiene tutte le voci di testo che corrispondono all'ID selezionato, allora se la rowz contiene qualche cosa, significa che ho trovato la voce ricercata
-        If Rowz.Length > 0 Then
-            'Risulta1: è il messaggio e lo aggiorno nel campo MSGSTRING con quello contenuto nella rowz all'id desiderato
-            MSGSTRING = StringaNonNull(Rowz(0)(Linguasel)) 'avendo trovato una stringa contenuta valida, la inserisco in MSGSTRING
-
-            TITLETYPE = StringaNonNull(Rowz(0)("TYPE"))
-        End If
-
-        'Analizzo il titolo della messaggistica personalizzata
-        Dim Rowz2() As DataRow = CommonMenu.Tables("MsgBox_Types").Select("ID = '" & TITLETYPE & "'")
-        '->trovo il titolo e lo inserisco in "risultato1"
-
-        If Rowz2.Length > 0 Then
-            Titolo = APPA_Title & " - " & CStr(Rowz2(0)(Linguasel))
-        End If
-        'gestione argomenti generico:
-        Dim Stringobello As New Stringclass
-        Dim sostituito As String = ""
-        ' If sprintf changed nothing, the message has no placeholder. The first argument is then
-        ' appended on a new line instead.
-        sostituito = Stringobello.sprintf(MSGSTRING, Arg, Nothing, Nothing, Nothing)
-        If sostituito <> MSGSTRING Then
-            MSGSTRING = sostituito
-        Else
-            If Not (Arg Is Nothing) Then
-                If Arg.Length > 0 Then
-                    If Not (Arg(0) Is "") Then
-                        MSGSTRING = MSGSTRING & vbNewLine & Arg(0)
-                    End If
-                End If
-            End If
-        End If
-
-        ' Table texts store apostrophes doubled, so they are collapsed here for display.
-        Titolo = Titolo.Replace("''", "'")
-        MSGSTRING = MSGSTRING.Replace("''", "'")
-        Dim default_staticTesto As String
-        default_staticTesto = default_Renamed
-        ' The dialog repeats until MASCHERA_INPUT_STRINGA_CUSTOM leaves the input unchanged under
-        ' goodkey, or the user cancels. After a rejected entry, the filtered text becomes the next
-        ' default.
-        Do
-            RISULTATO = CustomInputBox(owner, ApplicationMenu, Linguasel, MSGSTRING, Titolo, "", default_staticTesto, cancel, False, ParolaMode)
-            If cancel = True Then
-                Exit Do
-            End If
-            RISULTAtO2 = MASCHERA_INPUT_STRINGA_CUSTOM(RISULTATO, goodkey, "")
-            If RISULTAtO2 = RISULTATO Then Exit Do
-            default_staticTesto = RISULTAtO2
-        Loop
-        Gestione_InputBox = RISULTATO
-        CancelInout = cancel ' il valore di cancel rimane salvato qui fuori in cancel inout
-    End Function
-
-    ''' <summary>
-    ''' Shows localized message "MSG&lt;ID&gt;" from the MsgBox table. MsgBox_Types supplies only
-    ''' the icon; the title is always APPATitle. Arguments are merged in by DatoCondito.
-    ''' </summary>
-    Public Function Gestione_MsgBox(owner As Form, APPATitle As String, ApplicationMenu As DataSet, CommonMenu As DataSet, LinguaSel As String, tipo As Microsoft.VisualBasic.MsgBoxStyle, ID As Int16, Optional Arg() As String = Nothing) As MsgBoxResult
-        'function to manage a message box 
-        Dim title As String = ""
-        Dim Message As String = ""
-        ' "W" is the message type used when the ID has no row.
-        Dim TITLETYPE As String = "W"
-        ' The default icon is Asc("0") = 48, which as a MessageBoxIcon is the exclamation icon. It
-        ' is replaced only when the type row has an ICON value that ValidEsa0x accepts.
-        Dim Risultato3 As UInt64 = CByte(Asc("0"))
-        Dim Risultato4 As String
-        If LinguaSel Is "" Then LinguaSel = "L1"
-        Dim Rowz() As DataRow
-
-        'cerco il messaggio corrispondente alla lingua selezionata e il suo tipo
-        Rowz = ApplicationMenu.Tables("MsgBox").Select("ID = '" & "MSG" & Format(ID, "#0") & "'")
-        If Rowz.Length > 0 Then
-            Message = StringaNonNull(Rowz(0)(LinguaSel))
-            TITLETYPE = StringaNonNull(Rowz(0)("TYPE"))
-        End If
-
-        'vado a identificare l' icona eventuale da visualizzare e il titolo follow the title of the messaggio
-        Rowz = CommonMenu.Tables("MsgBox_Types").Select("ID = '" & TITLETYPE & "'")
-        If Rowz.Length > 0 Then
-            Risultato4 = CStr(Rowz(0)("ICON"))
-            If ValidEsa0x(Risultato4) Then
-                Risultato3 = ValEsa(Risultato4)
-            End If
-        End If
-
-        'preparo il messaggio facendo la sostituzione dei parametri
-        title = APPATitle
-        Message = DatoCondito(Message, Arg)
-
-        Message = Message.Replace("''", "'")
 
 
-        ' Under Option Strict Off, Risultato3 is converted implicitly to MessageBoxIcon.
-        Gestione_MsgBox = Gestione_MsgBox(owner, title, Message, tipo, Risultato3)
-    End Function
-
-    Public Function Gestione_MsgBox(ownerform As Form, Title As String, MessageContent As String, buttons As Microsoft.VisualBasic.MsgBoxStyle, micona As MessageBoxIcon) As MsgBoxResult
-        If CheckDev() Then
-            Dim wrapper As New WindowWrapper(ownerform.Handle)
-            ' The low three bits of a MsgBoxStyle select the button set, with the same numbers
-            ' MessageBoxButtons uses; YesNo, for example, is 4 in both.
-            Dim tipoPulsanti As Integer = 7 And CInt(buttons)
-            ' Keeps only the bits from 256 up, which hold the default-button choice with the
-            ' values of MessageBoxDefaultButton. Example: YesNo + DefaultButton2 = 260 gives
-            ' buttons 4 and default 256.
-            Dim pulsantePredefinito As Integer = CInt(buttons) - CInt(buttons) Mod 256
-            Gestione_MsgBox = CType(MessageBox.Show(CType(wrapper, IWin32Window), MessageContent, Title, CType(tipoPulsanti, MessageBoxButtons), micona, CType(pulsantePredefinito, MessageBoxDefaultButton)), MsgBoxResult)
-        Else
-            ' MessageBoxIcon and MsgBoxStyle give the four icons the same values (16, 32, 48, 64),
-            ' so the cast keeps the icon.
-            Gestione_MsgBox = MessageBoxHelper.ShowCenteredMsgBox(ownerform, MessageContent, Title, buttons, CType(micona, MsgBoxStyle))
-        End If
-    End Function
 
 
 #Region "Directories Functions"
@@ -1836,7 +1702,7 @@ Public Module EvneZa
         MS18bit = (id And &H1FFFF800) >> 11
     End Sub
 
-    Private Declare Ansi Sub GetLocalTime Lib "kernel32" (ByRef lpSystemTime As TimeModule.SYSTEMTIME)
+    Private Declare Ansi Sub GetLocalTime Lib "kernel32" (ByRef lpSystemTime As SYSTEMTIME)
 
     ''' <summary>
     ''' Appends a line to ErrorLog.log only while ErrorLog.ask exists in the log folder. With
@@ -1844,7 +1710,7 @@ Public Module EvneZa
     ''' are each retried for up to one second, after which the line is dropped without error.
     ''' </summary>
     Public Sub InstantErrorLog(stringa As String, timeflag As Boolean)
-        Dim ora As TimeModule.SYSTEMTIME
+        Dim ora As SYSTEMTIME
         Dim prefisso As String = ""
         If System.IO.File.Exists(Directory_Log_File_ECT() & "\ErrorLog.ask") Then
             If timeflag Then

@@ -158,6 +158,62 @@ Public Module FileModule
         IsValidFileNameOrPath = True
     End Function
 
+    Public Function FilenameIsAValidWindowsFileName(ByVal fileName As String) As Boolean
+        If fileName Is Nothing Then Return False
+        ' Determines if there are bad characters in the name.
+        Try
+
+            ' An empty string has no characters to intersect and is accepted.
+            Return Not fileName.Intersect(System.IO.Path.GetInvalidFileNameChars()).Any()
+
+        Catch
+            Return False
+        End Try
+
+
+    End Function
+    Public Function DisplayContainerNameIsOK(ByVal fileName As String) As Boolean
+        If fileName Is Nothing Then Return False
+
+        If StringModule.caratteri_proibiti(fileName, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890 -_") Then Return False
+
+        Try
+
+            Return Not fileName.Intersect(System.IO.Path.GetInvalidFileNameChars()).Any()
+
+        Catch
+            Return False
+        End Try
+
+    End Function
+    Public Function ProfileNameIsOK(ByVal fileName As String) As Boolean
+        If fileName Is Nothing Then Return False
+
+        If StringModule.caratteri_proibiti(fileName, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890 -_") Then Return False
+
+        Try
+
+            Return Not fileName.Intersect(System.IO.Path.GetInvalidFileNameChars()).Any()
+
+        Catch
+            Return False
+        End Try
+
+    End Function
+    Public Function TabNameIsOK(ByVal fileName As String) As Boolean
+        If fileName Is Nothing Then Return False
+
+        If StringModule.caratteri_proibiti(fileName, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890 -_") Then Return False
+
+        Try
+
+            Return Not fileName.Intersect(System.IO.Path.GetInvalidFileNameChars()).Any()
+
+        Catch
+            Return False
+        End Try
+
+    End Function
     ''' <summary>
     ''' Opening with FileShare.None fails while any other handle is open on the file. Every failure,
     ''' including a missing file or denied access, is reported as in use.
@@ -282,9 +338,9 @@ Public Module FileModule
         Loaded_DLL_FullPath = ""
         dllHandle = LoadLibrary(dllname)
         If dllHandle <> IntPtr.Zero Then
-            Dim C1 As New List(Of SCLibrary2.Module)
-            C1 = SCLibrary2.DllModules.CollectModules(Process.GetCurrentProcess())
-            For Each mymodule As SCLibrary2.Module In C1
+            Dim C1 As New List(Of ECTSCLibrary2.Module)
+            C1 = ECTSCLibrary2.DllModules.CollectModules(Process.GetCurrentProcess())
+            For Each mymodule As ECTSCLibrary2.Module In C1
                 ' Only the module name is lowered, so dllname must be passed in lower case to
                 ' match.
                 If mymodule.ModuleName.ToLower = dllname Then

@@ -1,6 +1,7 @@
 Imports GallaNor
-Imports GallaNor.CommonModuleAC
-Imports GallaNor.FormAndControlModule
+Imports CalneZa
+Imports CalneZa.CommonModuleAC
+Imports CalneZa.FormAndControlModule
 
 Namespace IxdeLio
 Public Class VirtualChannelsControl
@@ -584,7 +585,7 @@ Public Class VirtualChannelsControl
 
         If percorso = "" Then
             ' With no remembered folder, the DEVICE folder under the data directory is used.
-            percorso = EvneZa.GET_Directory_Data_BRISATIX("") & "\DEVICE\"
+            percorso = EvneZa.GET_Directory_Data_ECT("") & "\DEVICE\"
         End If
 
         Dim TEMP_Result As Boolean
@@ -620,7 +621,7 @@ Public Class VirtualChannelsControl
                                 trovatodefault = False
                                 ' The folder is remembered only after a valid file is chosen, so
                                 ' the next import starts there.
-                                SHARED_DATA.Salva_Settaggi(REMOTE_DEVICE_MANAGER, ALTER_DEVICE_MODE, SETTINGS_APP_NAME, "LoadExtraVariablesDevice", "Directory", GallaNor.FileModule.GetPath(DATASETS_(0)), trovatodefault, False)
+                                SHARED_DATA.Salva_Settaggi(REMOTE_DEVICE_MANAGER, ALTER_DEVICE_MODE, SETTINGS_APP_NAME, "LoadExtraVariablesDevice", "Directory", CalneZa.FileModule.GetPath(DATASETS_(0)), trovatodefault, False)
                                 Exit Do
                             End If
                         End If
