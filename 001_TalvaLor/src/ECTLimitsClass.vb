@@ -597,7 +597,7 @@ EXT_REALTIME:
 
             If GetCalibrationInfo_RAM(modulename, modulecodedtitle, DeviceFileFullPathWithMultiDeviceIDIFRequired, dbclock, DeviceIsCoded, calibrationtype_1based, 1, Base) Then
 
-                Dim null_address As DorroLio.ZenbeDor.AddressType = ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(True, device_name, False, True)
+                Dim null_address As CalneZa.AddressS = ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(True, device_name, False, True)
                 ' The static-table address only gates the reads; offsets are still taken from the
                 ' selected table's start.
                 If null_address.IsOK Then

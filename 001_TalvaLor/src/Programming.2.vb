@@ -84,7 +84,7 @@ Partial Public Class Programming
             Stringa_Canale_Interfaccia_CAN = StriZeri(CodiceInterfacciaCan, 5)
             Stringa_Anno = Trim(Year(Now))
             Stringa_Mese = MeseInglese(Month(Now))
-            Stringa_Giorno = StriZeri(Val(Day(Now)), 2)
+            Stringa_Giorno = StriZeri(Val(DateAndTime.Day(Now)), 2)
             PointerToPacchetto = 0
             Pacchetto(PointerToPacchetto) = Asc(Mid(Stringa_Canale_Interfaccia_CAN, 1, 1))
             PointerToPacchetto = PointerToPacchetto + 1

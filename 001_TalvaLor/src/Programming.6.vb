@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System.Runtime.InteropServices
 
-Imports DorroLio.ELVENODbModule
+Imports DorroLio.EFIDbModule
 Imports TalvaLor.DeviceProperties
 Imports System.IO
 Imports GallaNor.HardPasswordModule

@@ -13,6 +13,7 @@ Imports DorroLio, DorroLio.EvmeLor
 Partial Public Class Programming
 
     Private _progressBar As CalneZa.BarForm
+    Private Declare Function GetKeyState Lib "user32" (ByVal p0 As Integer) As Short
     Private Declare Function PostMessageA Lib "user32" (ByVal hwnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As IntPtr
 
     ''' <summary>
@@ -428,7 +429,7 @@ Partial Public Class Programming
 
         RisultatoProgramming = Messaggio_TrasmissioneOk_Index
 
-        If Not _communication.SCO_get_indirizzo_inizio_tab_statica(OfflineAddressing, DeviceName, False).IsOK Then
+        If Not _communication.SCO_get_indirizzo_inizio_tab_statica(StaticTableMode, DeviceName, False).IsOK Then
 
             _communication.MessaggioProblemaComunicazione(DeviceName, _commonMenu, LanguageCode, "", False)
 
@@ -537,7 +538,7 @@ salta:
 
                     End If
 
-                    Randomize(Timer)
+                    Randomize(DateAndTime.Timer)
 
                     WWStatus = 0
                     For WWIndex = 0 To 31
@@ -608,7 +609,7 @@ salta:
                         _communication.SCO_WriteCAN_ArrayBytes_Versioni(DeviceName, WWid, WWBuffer, 1, 4)
                         msPause(150)
 
-                        _communication.SCO_ReadCAN_ArrayBytes_Versioni(OfflineAddressing, DeviceName, WWid, SBufferToFile, 4)
+                        _communication.SCO_ReadCAN_ArrayBytes_Versioni(StaticTableMode, DeviceName, WWid, SBufferToFile, 4)
                         Dim sendbuffer(-1) As Byte
                         ReDim sendbuffer(4)
 

@@ -14,6 +14,7 @@ Public Class DeviceMapClass
         PrgOnElf_ADDR = 2
     End Enum
 
+    Private _fullPath As String = ""
     Private _path As String = ""
     Private _extendedName As String = ""
     Private _deviceKey As String = ""
@@ -77,6 +78,7 @@ Public Class DeviceMapClass
     ''' NAME#KEY (or NAME), the extended name the file name without extension.
     ''' </summary>
     Public Sub SetDevice(ByVal DeviceFullPath As String)
+        _fullPath = DeviceFullPath
         _path = System.IO.Path.GetDirectoryName(DeviceFullPath)
         _extendedName = System.IO.Path.GetFileNameWithoutExtension(DeviceFullPath)
         _deviceKey = Split(_extendedName, ".")(0).ToUpper
@@ -95,6 +97,16 @@ Public Class DeviceMapClass
 
     Public Function GetDeviceExtendedName() As String
         Return _extendedName
+    End Function
+
+    Public Function GetDeviceFileFullRealPathWITHMultiDeviceID() As String
+        Return _fullPath
+    End Function
+
+    ''' <summary>The device file itself: the path without the #KEY of a multi-device.</summary>
+    Public Function GetDeviceFileFullRealPathWithOUTMultiDeviceID() As String
+        If _multiDeviceSpec = "" Then Return _fullPath
+        Return System.IO.Path.Combine(_path, _extendedName.Remove(GetDevicename().Length, _multiDeviceSpec.Length + 1) & System.IO.Path.GetExtension(_fullPath))
     End Function
 
     Public Function GetMultiDeviceSpec() As String

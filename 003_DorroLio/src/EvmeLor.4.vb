@@ -347,7 +347,7 @@ Partial Public Class EvmeLor
             ' after conversion formulas are loaded, so later cache hits return it with them.
             ' Other AlterParameter values are stored without them.
             If MyReadXML_general Then
-                If AlterParameter = AlterDeviceEnum.noalter Then
+                If AlterParameter = AlterDeviceEnum.DoNotAlterDevice Then
                     If LoadConversionFormulas(Db, MyRemotableInterface, AlterParameter) Then
 
                         Dim ColSel As DataColumnCollection = Db.Tables("CalibrationScalings").Columns
@@ -496,7 +496,7 @@ Partial Public Class EvmeLor
                 End If
 
                 If localmyreadxml_device_success Then
-                    If AlterParameter = AlterDeviceEnum.noalter Then
+                    If AlterParameter = AlterDeviceEnum.DoNotAlterDevice Then
                         LoadConversionFormulas(db, MyRemotableInterface, AlterParameter)
                     End If
 

@@ -139,7 +139,7 @@ Partial Public Class EvmeLor
     Public Sub Cancella_Settaggi(ByVal MyRemotableInterface As IRemoteDeviceManagementInterface, ByVal AlterParameter As AlterDeviceEnum, ByVal username As String, ByVal Sezione As String, ByVal Elemento As String, Optional ByRef trovato As Boolean = False)
         If Trim(username) = "" Then Exit Sub
 
-        trovato = WinUsers_Delete_Value(MyRemotableInterface, AlterParameter, username, Sezione, Elemento)
+        trovato = DeleteProfileSetting(MyRemotableInterface, AlterParameter, username, Sezione, Elemento)
 
     End Sub
 

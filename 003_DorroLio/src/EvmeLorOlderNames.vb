@@ -1,3 +1,4 @@
+Imports CalneZa.RegistryUtilityModule
 Namespace Global.DorroLio
 
 ' The names under which the older copy of EvmeLor (004) offered these members, still called by the

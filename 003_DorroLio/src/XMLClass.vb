@@ -862,7 +862,7 @@ Public Class XMLClass
         Dim cpi As Short
         Dim bpi As Byte
 
-        Dim ECTCommObj As New SyneBex("127.0.0.1", False, False)
+        Dim ECTCommObj As New SyneBex("127.0.0.1", False)
         If Not ECTCommObj Is Nothing Then
             Dim ci_sono_init_in_corso = False
             If ECTCommObj.RisultatoLetturaAutorizzazioni = False Then

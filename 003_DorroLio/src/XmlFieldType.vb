@@ -14,6 +14,13 @@ Public Enum ColumnTypeEnum As Integer
     Int = XmlFieldType.TypeInt32
 End Enum
 
+''' <summary>Field types of the shared device data, as AggiungiCampo codes.</summary>
+Public Class ECTSharedDataType
+    Public Enum eType As Integer
+        Int32 = XmlFieldType.TypeInt32
+    End Enum
+End Class
+
 ''' <summary>Brings a database loaded by EFIDbOpen up to the current layout.</summary>
 Public Class EFIDtbUpdater
     Implements IDisposable
