@@ -1,8 +1,9 @@
 /* Stand-in for the Windows kernel32.dll calls the suite makes that Mono does not serve. Built as
- * Bin/libkernel32.so and Bin/libKernel32.so, the names Mono probes for "kernel32",
- * "kernel32.dll" and "Kernel32.dll". LoadLibraryA looks for the library first in this file's own
- * folder (the programs' Bin folder), ignoring letter case as Windows does, so it finds the
- * stand-ins named EcbClientDLL.dll, bingen.dll and so on. */
+ * Bin/libkernel32.so, the name Mono probes for "kernel32". Mono's own config sends "kernel32.dll"
+ * (any case) to its internal table, so the assemblies that declare that name carry a dllmap
+ * (kernel32.dll.config, copied as CalneZa.dll.config) pointing it here. LoadLibraryA looks for the
+ * library first in this file's own folder (the programs' Bin folder), ignoring letter case as
+ * Windows does, so it finds the stand-ins named EcbClientDLL.dll, bingen.dll and so on. */
 #define _GNU_SOURCE
 #include <dirent.h>
 #include <dlfcn.h>
