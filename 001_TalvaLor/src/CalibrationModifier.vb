@@ -3598,7 +3598,7 @@ finemessaggio:
         Me.passaggella.ChangedMemoryAreaSize = Size
 
         Try
-            Dim cippato As IntPtr = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_MAINMENU_MSG_MANAGER")
+            Dim cippato As IntPtr = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_MAINMENU_MSG_MANAGER")
             ' No such window means no notification and no error.
             If Not cippato.ToInt32 = 0 Then
                 Dim strToSend(Me.passaggella.StructureSize()) As Byte 'Prepare the values to be passed

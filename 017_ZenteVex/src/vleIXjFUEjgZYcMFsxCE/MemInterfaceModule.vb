@@ -39,7 +39,7 @@ Module MemInterfaceModule
 
         Dim hWnd As System.IntPtr
 
-        hWnd = FindProcessByWindowName(Nothing, "EFI_ECTDN_MAINMENU_MSG_MANAGER", True)
+        hWnd = FindProcessByWindowName(Nothing, "ELVENO_ECTDN_MAINMENU_MSG_MANAGER", True)
 
         ' A zero handle means no main menu window was found; the notification is then dropped, not
         ' retried.
@@ -58,7 +58,7 @@ Module MemInterfaceModule
 
         Dim hWnd As System.IntPtr
 
-        hWnd = FindProcessByWindowName(Nothing, "EFI_ECTDN_MAINMENU_MSG_MANAGER", True)
+        hWnd = FindProcessByWindowName(Nothing, "ELVENO_ECTDN_MAINMENU_MSG_MANAGER", True)
 
         If hWnd.ToInt32 <> 0 Then
             SuperSendMessage(hWnd, WM_ECTDN_NOTIFY_WINDOWSTATE, 5, pFLAG)

@@ -16,7 +16,7 @@ Module CalibrationNotifier
         Dim hWnd As IntPtr
         ' Any failure is ignored. A failed lookup leaves hWnd at zero, so nothing is sent.
         On Error Resume Next
-        hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_MAINMENU_MSG_MANAGER")
+        hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_MAINMENU_MSG_MANAGER")
         If hWnd <> 0 Then
             CalneZa.MessageModule.SuperSendMessage(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_NOTIFY, 3, b)
         End If
@@ -25,7 +25,7 @@ Module CalibrationNotifier
         ' Lookup and send errors are swallowed without any report.
         Try
             Dim hWnd As IntPtr
-            hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_MAINMENU_MSG_MANAGER")
+            hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_MAINMENU_MSG_MANAGER")
             If hWnd.ToInt32 <> 0 Then
                 CalneZa.MessageModule.SuperSendMessage(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_NOTIFY_WINDOWSTATE, 3, b)
             End If
@@ -257,7 +257,7 @@ Module CalibrationNotifier
         infoText = infoText + New String(DatiTx.Descriptor).Trim
         MyDati_as_text = infoText
         Dim hWnd As IntPtr
-        hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_MAINMENU_MSG_MANAGER")
+        hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_MAINMENU_MSG_MANAGER")
         If hWnd.ToInt32 <> 0 Then
             ' ToByteArray replaces this array. Its length must not exceed StructureSize, because
             ' allBytes reserves only StructureSize bytes ahead of the extra records, which are

@@ -37,7 +37,7 @@ Module MainMenuNotifier
         ' main menu received the value.
         On Error Resume Next
         Dim hWnd As IntPtr
-        hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_MAINMENU_MSG_MANAGER")
+        hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_MAINMENU_MSG_MANAGER")
         ' A zero handle means no window has that name; then nothing is sent.
         If hWnd.ToInt32() <> 0 Then
             CalneZa.MessageModule.SuperSendMessage(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_NOTIFY, 5, value)
@@ -50,7 +50,7 @@ Module MainMenuNotifier
     Public Sub NotifyMainMenuWindowState(ByVal value As Integer)
         On Error Resume Next
         Dim hWnd As IntPtr
-        hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_MAINMENU_MSG_MANAGER")
+        hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_MAINMENU_MSG_MANAGER")
         If hWnd.ToInt32() <> 0 Then
             CalneZa.MessageModule.SuperSendMessage(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_NOTIFY_WINDOWSTATE, 5, value)
         End If
