@@ -116,12 +116,15 @@ Public Module CommonModuleAC
 
     ''' <summary>
     ''' A user name is the name of its folder USER\name.USR without the ending: a .USR ending
-    ''' is taken off and the rest trimmed, so "DEFAULT.USR" becomes "DEFAULT".
+    ''' is taken off and the rest trimmed, so "DEFAULT.USR" becomes "DEFAULT". True when the name
+    ''' changed.
     ''' </summary>
-    Public Sub CorreggiUserName(ByRef userName As String)
+    Public Function CorreggiUserName(ByRef userName As String) As Boolean
+        Dim given As String = userName
         userName = Trim(userName)
         If userName.ToUpper.EndsWith(".USR") Then userName = userName.Substring(0, userName.Length - 4).Trim
-    End Sub
+        Return userName <> given
+    End Function
 
     ''' <summary>
     ''' DataTable.Select compares text without case. When caseSensitive is True, only the rows

@@ -10,11 +10,19 @@ Partial Public Module EvneZa
     End Function
 
     ''' <summary>
-    ''' The data folder (DEVICE, USER, ...) lies in the same folder as the installation.
+    ''' The data folder (DEVICE, USER, ...): the "DataPath" setting once the main menu's settings
+    ''' have moved it (SET_Directory_Data_ECT), else the installation folder.
     ''' </summary>
     Public Function GET_Directory_Data_ECT(Optional ByVal SubFolder As String = "") As String
-        Return GET_Directory_Installation_ECT(SubFolder)
+        Dim dataPath As String = CStr(GetJalriRiaSettingRegistryValue("DataPath", ""))
+        If dataPath = "" Then Return GET_Directory_Installation_ECT(SubFolder)
+        If SubFolder = "" Then Return dataPath
+        Return dataPath & "\" & SubFolder
     End Function
+
+    Public Sub SET_Directory_Data_ECT(ByVal folder As String)
+        SetJalriRiaSettingRegistryValue("DataPath", folder)
+    End Sub
 
     ''' <summary>
     ''' The XML file that keeps the conversion formulas, read into the "ConversionFormulaDb" DataSet.
