@@ -51,13 +51,13 @@ Namespace CalibrationEditing
             message &= "; "
             message &= New String(e.ECTObjectGUID).Trim
             message &= "; "
-            message &= New String(e.FullDeviceNameWithMultiIDAndElf).Trim
+            message &= New String(e.FullDeviceName).Trim
             message &= "; "
             message &= New String(e.Descriptor).Trim
             MessageModule.SendDebugMessage(1, message)
             ' The debug line is sent first, so ignored requests (no device name, or calibration
             ' index 0) still appear in the log.
-            If New String(e.FullDeviceNameWithMultiIDAndElf).Trim = "" Or e.CalibrationIndex1based = 0 Then Exit Sub
+            If New String(e.FullDeviceName).Trim = "" Or e.CalibrationIndex1based = 0 Then Exit Sub
             Dim found As Boolean = False
             Dim session As CalibrationSession = Nothing
             For Each session In Sessions
@@ -91,7 +91,7 @@ Namespace CalibrationEditing
         ''' Parameters in order: device name, type name, descriptor and 1-based index.
         ''' </summary>
         Public Function BuildMessage(ByVal session As CalibrationSession, ByVal messageKey As String) As String
-            Dim parameters() As String = New String() {New String(session.EditData.FullDeviceNameWithMultiIDAndElf).Trim, ECTCalibrationMethods.CalibrationTypeName(session.EditData.CalibrationType), New String(session.EditData.Descriptor).Trim, CStr(session.EditData.CalibrationIndex1based).Trim}
+            Dim parameters() As String = New String() {New String(session.EditData.FullDeviceName).Trim, ECTCalibrationMethods.CalibrationTypeName(session.EditData.CalibrationType), New String(session.EditData.Descriptor).Trim, CStr(session.EditData.CalibrationIndex1based).Trim}
             Return MainMenuStartup.GetTaskText("MsgBox", messageKey, parameters)
         End Function
 
@@ -177,11 +177,11 @@ Namespace CalibrationEditing
             message &= "; "
             message &= New String(e.ECTObjectGUID).Trim
             message &= "; "
-            message &= New String(e.FullDeviceNameWithMultiIDAndElf).Trim
+            message &= New String(e.FullDeviceName).Trim
             message &= "; "
             message &= New String(e.Descriptor).Trim
             MessageModule.SendDebugMessage(1, message)
-            If New String(e.FullDeviceNameWithMultiIDAndElf).Trim = "" Or e.CalibrationIndex1based = 0 Then Exit Sub
+            If New String(e.FullDeviceName).Trim = "" Or e.CalibrationIndex1based = 0 Then Exit Sub
             For Each session As CalibrationSession In Sessions
                 If EvneZa.UguaglianzaDatiEditazioneCalibrazione(session.EditData, e) Then
                     If session.ClientGuids(e.ECTModifierClientID).Contains(New String(e.ECTObjectGUID)) Then session.ClientGuids(e.ECTModifierClientID).Remove(New String(e.ECTObjectGUID))
@@ -229,7 +229,7 @@ Namespace CalibrationEditing
         ''' not skip client ID 1.
         ''' </summary>
         Public Sub ResetSessionState(ByVal e As EvneZa.PassaggioDatiEditazioneCalibrazione)
-            If New String(e.FullDeviceNameWithMultiIDAndElf).Trim = "" Or e.CalibrationIndex1based = 0 Then Exit Sub
+            If New String(e.FullDeviceName).Trim = "" Or e.CalibrationIndex1based = 0 Then Exit Sub
             For Each session As CalibrationSession In Sessions
                 If EvneZa.UguaglianzaDatiEditazioneCalibrazione(session.EditData, e) Then
                     If session.Modified Then session.Modified = False
@@ -425,7 +425,7 @@ Namespace CalibrationEditing
         ''' </summary>
         Public Sub RecordChange(ByVal e As EvneZa.PassaggioDatiEditazioneCalibrazione, ByVal changes() As EvneZa.ModifiedByteInfo)
             If e.ECTModifierClientID = 1 Then Exit Sub
-            If New String(e.FullDeviceNameWithMultiIDAndElf).Trim = "" Or e.CalibrationIndex1based = 0 Then Exit Sub
+            If New String(e.FullDeviceName).Trim = "" Or e.CalibrationIndex1based = 0 Then Exit Sub
             Dim found As Boolean = False
             Dim session As CalibrationSession = Nothing
             For Each session In Sessions
@@ -451,7 +451,7 @@ Namespace CalibrationEditing
                     session.EditData.ECTObjectGUID = e.ECTObjectGUID
                     session.EditData.ChangedMemoryAreaStartAddress = e.ChangedMemoryAreaStartAddress
                     session.EditData.ChangedMemoryAreaSize = e.ChangedMemoryAreaSize
-                    session.EditData.FullDeviceNameWithMultiIDAndElf = e.FullDeviceNameWithMultiIDAndElf
+                    session.EditData.FullDeviceName = e.FullDeviceName
                     session.EditData.CalibrationType = e.CalibrationType
                     session.EditData.Descriptor = e.Descriptor
                     session.EditData.CalibrationIndex1based = e.CalibrationIndex1based
@@ -979,7 +979,7 @@ Namespace CalibrationEditing
                     End If
 
                     Dim deviceFileName As String
-                    deviceFileName = New String(EditData.FullDeviceNameWithMultiIDAndElf)
+                    deviceFileName = New String(EditData.FullDeviceName)
                     deviceFileName = deviceFileName.Trim & ".XML"
 
                     Dim deviceIndex As Integer = MainMenuStartup.SharedData.GetDevice_Index(deviceFileName)
@@ -1010,7 +1010,7 @@ Namespace CalibrationEditing
                 Dim versionAddress As ULong
                 Dim versionSize As Integer
                 Dim deviceFileName As String
-                deviceFileName = New String(EditData.FullDeviceNameWithMultiIDAndElf)
+                deviceFileName = New String(EditData.FullDeviceName)
                 deviceFileName = deviceFileName.Trim & ".XML"
                 Dim deviceIndex As Integer = MainMenuStartup.SharedData.GetDevice_Index(deviceFileName)
                 Dim deviceKey As String = MainMenuStartup.SharedData.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(deviceFileName)
@@ -1161,7 +1161,7 @@ Namespace CalibrationEditing
             ''' </summary>
             Public Function GetKey() As String
                 Dim deviceName As String
-                deviceName = New String(EditData.FullDeviceNameWithMultiIDAndElf)
+                deviceName = New String(EditData.FullDeviceName)
                 deviceName = deviceName.Trim.ToUpper
                 Dim typeName As String = ECTCalibrationMethods.CalibrationTypeName(EditData.CalibrationType)
                 Dim indexText As String = CStr(EditData.CalibrationIndex1based)
@@ -1176,7 +1176,7 @@ Namespace CalibrationEditing
             ''' </summary>
             Public Sub ApplyUndoRedo(ByVal undo As Boolean)
                 Dim deviceFileName As String
-                deviceFileName = New String(EditData.FullDeviceNameWithMultiIDAndElf)
+                deviceFileName = New String(EditData.FullDeviceName)
                 deviceFileName = deviceFileName.Trim & ".XML"
                 Dim deviceIndex As Integer = MainMenuStartup.SharedData.GetDevice_Index(deviceFileName)
                 Dim deviceKey As String = MainMenuStartup.SharedData.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(deviceFileName)
@@ -1395,7 +1395,7 @@ Namespace CalibrationEditing
                 Dim aretConv, fileFound As Boolean
                 Dim versionAddress As ULong
                 Dim versionSize, checksumError As Integer
-                Dim deviceName As String = New String(EditData.FullDeviceNameWithMultiIDAndElf)
+                Dim deviceName As String = New String(EditData.FullDeviceName)
                 Dim deviceFileName As String = deviceName.Trim & ".XML"
                 Dim deviceIndex As Integer = MainMenuStartup.SharedData.GetDevice_Index(deviceFileName)
                 Dim deviceKey As String = MainMenuStartup.SharedData.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(deviceFileName)

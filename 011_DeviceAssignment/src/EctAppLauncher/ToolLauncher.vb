@@ -1,5 +1,5 @@
 Imports System.Windows.Forms
-Imports GallaNor.ConstModule
+Imports CalneZa.ConstModule
 Imports CalneZa.ProcessAndWindowModule
 Imports CalneZa.EvneZa
 Imports CalneZa.RegistryUtilityModule

@@ -463,7 +463,7 @@ Module MainMenuStartup
         GetScreenWorkingArea(targetForm, formArea)
         Dim usableArea As Rectangle
         Dim formScreen As Screen = Screen.FromControl(targetForm)
-        FormAndControlModule.AreaUtile(formScreen, usableArea)
+        FormAndControlModule.AreaUtile(targetForm, usableArea)
         height = usableArea.Height - formArea.Height
         top = formArea.Bottom
     End Sub

@@ -1,0 +1,17 @@
+Namespace EctAppLauncher
+    Module ProcessStart
+        ''' <summary>
+        ''' Starts a tool and does not wait for it; False when it cannot be started. Under Mono a
+        ''' .exe is run by the runtime itself. The tool inherits the current folder.
+        ''' </summary>
+        Public Function ExecProcessAndLetGo(ByVal fileName As String, ByVal arguments As String) As Boolean
+            Try
+                Process.Start(New ProcessStartInfo(fileName, arguments) With {.UseShellExecute = False})
+                Return True
+            Catch ex As Exception
+                CalneZa.CommonModuleAC.SuperDebugPrint("catch: " & ex.Message)
+                Return False
+            End Try
+        End Function
+    End Module
+End Namespace
