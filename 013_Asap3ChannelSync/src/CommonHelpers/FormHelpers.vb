@@ -89,7 +89,7 @@ Module FormHelpers
     End Function
 
     Function GetOpenFileMenuItem(ListName As String, ByVal ItemName As String) As String
-        Return CalneZa.EvneZa.GetMenuItem(ListName, ItemName)
+        Return CalneZa.EvneZa.GetMenuItem(Globals.SessionState.MenuDataSet, "CmdOpenFile", Globals.SessionState.CurrentLanguage, ListName, ItemName)
     End Function
     Function ShowMessage(ByVal Chiamata As Form, ByVal Testo As String,
                              Optional ByVal MsgBox_Style As MsgBoxStyle = MsgBoxStyle.OkOnly,

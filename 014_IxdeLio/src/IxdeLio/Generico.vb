@@ -21,7 +21,7 @@ Public Module Generico
     Public CommonAboutBox As ECTSBUILibraryAC.AboutBox
     Public ApplicationLevelSettingsObj As CalneZa.ECTGPSettings
     Public MyRemoteDatabaseManagementStartStopObj As RemoteDeviceManagementStartStopClass
-    Public MyRemote32AgentStartStopObj As Remotable32AgentStartStopClass
+    Public MyRemote32AgentStartStopObj As GallaNor.RemotableCOMMStartStopClass
 
     Public contextMenuTableAsDictionary As Dictionary(Of String, String)
 

@@ -31,14 +31,14 @@ Namespace MelriZa
     Public tolleranzadouble As Double = 0.0001
     Private colValue As Byte = 0
     Private _defaultMode As Byte = 1
-    Private _mainGrid As TalvaLor.DBDataGridView
-    Private _scalingGrid As TalvaLor.DBDataGridView
-    Private _appearanceGrid As TalvaLor.DBDataGridView
-    Private _limitsGrid As TalvaLor.DBDataGridView
-    Private GridLedPanel As TalvaLor.DBDataGridView
-    Private _sliderGrid As TalvaLor.DBDataGridView
+    Private _mainGrid As CalneZa.DBDataGridView
+    Private _scalingGrid As CalneZa.DBDataGridView
+    Private _appearanceGrid As CalneZa.DBDataGridView
+    Private _limitsGrid As CalneZa.DBDataGridView
+    Private GridLedPanel As CalneZa.DBDataGridView
+    Private _sliderGrid As CalneZa.DBDataGridView
 
-    Public Sub AzioneSuCellaGriglia_Valore(ByVal grid As TalvaLor.DBDataGridView, ByVal Riga As Integer, ByVal Colonna As Integer)
+    Public Sub AzioneSuCellaGriglia_Valore(ByVal grid As CalneZa.DBDataGridView, ByVal Riga As Integer, ByVal Colonna As Integer)
       Dim colonna_changeValueManuale As Integer
       If Not (_isDirty) Then
         _isDirty = True
@@ -109,7 +109,7 @@ Namespace MelriZa
     End Sub
 
     Private Sub CheckBoxValue_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs)
-      Dim grid As TalvaLor.DBDataGridView = CType(sender, TalvaLor.DBDataGridView)
+      Dim grid As CalneZa.DBDataGridView = CType(sender, CalneZa.DBDataGridView)
       If grid.IsCurrentCellDirty Then
         Dim wasenabled As Boolean
         wasenabled = Me.Enabled

@@ -55,7 +55,7 @@ Partial Class FrmStripChartProp2
     Me.DataGridViewTextBoxColumn3 = New System.Windows.Forms.DataGridViewTextBoxColumn()
     Me.DataGridViewTextBoxColumn4 = New System.Windows.Forms.DataGridViewTextBoxColumn()
     Me.DataGridViewTextBoxColumn5 = New System.Windows.Forms.DataGridViewTextBoxColumn()
-    Me.ElementiGrid = New MelriZa.DBDataGridView()
+    Me.ElementiGrid = New CalneZa.DBDataGridView()
     Me.IndiceBase1ChartList = New System.Windows.Forms.DataGridViewTextBoxColumn()
     Me.NameC = New System.Windows.Forms.DataGridViewTextBoxColumn()
     Me.DescC = New System.Windows.Forms.DataGridViewTextBoxColumn()

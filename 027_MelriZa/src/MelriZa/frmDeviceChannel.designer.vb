@@ -28,12 +28,12 @@ Partial Class frmDeviceChannel
         Dim TreeNode1 As System.Windows.Forms.TreeNode = New System.Windows.Forms.TreeNode("*")
         Dim DataGridViewCellStyle1 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
         Me.ButtonPanel = New System.Windows.Forms.Panel()
-        Me.ListaDevice_Scartati = New MelriZa.DBDataGridView()
+        Me.ListaDevice_Scartati = New CalneZa.DBDataGridView()
         Me.SelectB = New System.Windows.Forms.Button()
         Me.CancelB = New System.Windows.Forms.Button()
         Me.SplitDeviceChannel = New System.Windows.Forms.SplitContainer()
         Me.SplitDeviceDescrittore = New System.Windows.Forms.SplitContainer()
-        Me.ListaDevice = New MelriZa.DBDataGridView()
+        Me.ListaDevice = New CalneZa.DBDataGridView()
         Me.SplitDescrittoreTabella = New System.Windows.Forms.SplitContainer()
         Me.ListaDescrittori = New System.Windows.Forms.ComboBox()
         Me.LayoutTabella = New System.Windows.Forms.TableLayoutPanel()
@@ -46,7 +46,7 @@ Partial Class frmDeviceChannel
         Me.Splitter_Gruppi_caanali = New System.Windows.Forms.SplitContainer()
         Me.Tree_gruppi = New System.Windows.Forms.TreeView()
         Me.Tree_ImageList = New System.Windows.Forms.ImageList(Me.components)
-        Me.ListaCanali = New MelriZa.DBDataGridView()
+        Me.ListaCanali = New CalneZa.DBDataGridView()
         Me.ReloadTimer = New System.Windows.Forms.Timer(Me.components)
         Me.MainLayout = New System.Windows.Forms.TableLayoutPanel()
         Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
@@ -414,12 +414,12 @@ Partial Class frmDeviceChannel
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents ListaDevice As MelriZa.DBDataGridView
+    Friend WithEvents ListaDevice As CalneZa.DBDataGridView
     Friend WithEvents ButtonPanel As System.Windows.Forms.Panel
     Friend WithEvents SelectB As System.Windows.Forms.Button
     Friend WithEvents CancelB As System.Windows.Forms.Button
     Friend WithEvents SplitDeviceChannel As System.Windows.Forms.SplitContainer
-    Friend WithEvents ListaCanali As MelriZa.DBDataGridView
+    Friend WithEvents ListaCanali As CalneZa.DBDataGridView
     Friend WithEvents LayOutZonaCanali As System.Windows.Forms.TableLayoutPanel
 
     Friend WithEvents PanelFind As System.Windows.Forms.Panel

@@ -51,7 +51,7 @@ Module CalibrationTableTools
     ''' breakpoint 2. vettore_visualizzato keeps raw values with row 0 holding the BP1 axis, column
     ''' 0 the BP2 axis and data at 1-based indices. Returns True only when every download succeeded.
     ''' </summary>
-    Public Function FillGridFromTable(ByVal windowIndex As Integer, ByVal control As TalvaLor.CtrlWinClass, ByVal pot As MelriZa.Controllo_tipo_potenziometro, ByVal grid As MelriZa.DBDataGridView) As Boolean
+    Public Function FillGridFromTable(ByVal windowIndex As Integer, ByVal control As TalvaLor.CtrlWinClass, ByVal pot As MelriZa.Controllo_tipo_potenziometro, ByVal grid As CalneZa.DBDataGridView) As Boolean
         Dim result As Boolean
         Dim maxValue As Double
         Dim title As String
@@ -385,7 +385,7 @@ SkipAll:
 
     End Function
     '### CARICA SFONDO E COLORE SCRITTE TABELLA POTENZIOMETRO
-    Public Sub ApplyHeaderStyle(ByRef grid As MelriZa.DBDataGridView)
+    Public Sub ApplyHeaderStyle(ByRef grid As CalneZa.DBDataGridView)
         grid.RowHeadersDefaultCellStyle.BackColor = W7kHE9rWcbWLx9JQ3mTM.AppState.TextColor
         grid.ColumnHeadersDefaultCellStyle.BackColor = W7kHE9rWcbWLx9JQ3mTM.AppState.TextColor
     End Sub
@@ -567,7 +567,7 @@ SkipAll:
     ''' Opens the calibration map when a password content is known, points the data offset at the
     ''' current BP3 plane and then rebuilds the grid.
     ''' </summary>
-    Public Function LoadTableForBreakPoint(ByVal windowIndex As Integer, ByVal control As TalvaLor.CtrlWinClass, ByVal pot As MelriZa.Controllo_tipo_potenziometro, ByVal grid As MelriZa.DBDataGridView) As Boolean
+    Public Function LoadTableForBreakPoint(ByVal windowIndex As Integer, ByVal control As TalvaLor.CtrlWinClass, ByVal pot As MelriZa.Controllo_tipo_potenziometro, ByVal grid As CalneZa.DBDataGridView) As Boolean
 
         If W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible And pot.ContenutoCampoPerAperturaMappa <> "" Then
 
@@ -680,7 +680,7 @@ SkipAll:
     ''' colour encodes the write state. The search runs only when a breakpoint value or the colour
     ''' has changed since the last call.
     ''' </summary>
-    Public Sub HighlightActiveCell(ByRef control As TalvaLor.CtrlWinClass, ByRef pot As MelriZa.Controllo_tipo_potenziometro, ByRef grid As MelriZa.DBDataGridView, ByRef windowIndex As Short, ByRef controlId As Short, ByRef bp1Value As Double, ByRef bp2Value As Double)
+    Public Sub HighlightActiveCell(ByRef control As TalvaLor.CtrlWinClass, ByRef pot As MelriZa.Controllo_tipo_potenziometro, ByRef grid As CalneZa.DBDataGridView, ByRef windowIndex As Short, ByRef controlId As Short, ByRef bp1Value As Double, ByRef bp2Value As Double)
         Dim headerValue As Double
         Dim nearestColumnValue As Double
         Dim nearestRowValue As Double
@@ -951,7 +951,7 @@ SkipAll:
     ''' as after the grid shrank, are ignored. The colours match the defaults set at the end of
     ''' FillGridFromTable.
     ''' </summary>
-    Public Sub ResetLastCellColor(ByRef control As TalvaLor.CtrlWinClass, ByRef pot As MelriZa.Controllo_tipo_potenziometro, ByRef grid As MelriZa.DBDataGridView, ByVal windowIndex As Short, ByVal controlId As Integer)
+    Public Sub ResetLastCellColor(ByRef control As TalvaLor.CtrlWinClass, ByRef pot As MelriZa.Controllo_tipo_potenziometro, ByRef grid As CalneZa.DBDataGridView, ByVal windowIndex As Short, ByVal controlId As Integer)
         '#### CORRENTE SFONDO GRIGLIA POTENZIOMETRO
         If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).Loaded = False Then Exit Sub
 
@@ -1317,7 +1317,7 @@ StoreDone:
     ''' hidden, and every earlier row or column gets a copy of the current one's data. Nothing is
     ''' done when AppState.NextIndex is 1.
     ''' </summary>
-    Public Sub MirrorSymmetricArray(ByVal windowIndex As Integer, ByVal control As TalvaLor.CtrlWinClass, ByVal pot As MelriZa.Controllo_tipo_potenziometro, ByVal grid As MelriZa.DBDataGridView)
+    Public Sub MirrorSymmetricArray(ByVal windowIndex As Integer, ByVal control As TalvaLor.CtrlWinClass, ByVal pot As MelriZa.Controllo_tipo_potenziometro, ByVal grid As CalneZa.DBDataGridView)
 
         If W7kHE9rWcbWLx9JQ3mTM.AppState.NextIndex = 1 Then Exit Sub
 
@@ -1407,7 +1407,7 @@ StoreDone:
     ''' column 0 a row header, and anything else a data cell. All three use NByteSingleValue and
     ''' DataRow_Signed for the conversion. Nothing is drawn while the grid is hidden.
     ''' </summary>
-    Public Sub UpdateGridCellDisplay(ByRef pot As MelriZa.Controllo_tipo_potenziometro, ByVal row As Short, ByVal column As Short, ByRef grid As MelriZa.DBDataGridView)
+    Public Sub UpdateGridCellDisplay(ByRef pot As MelriZa.Controllo_tipo_potenziometro, ByVal row As Short, ByVal column As Short, ByRef grid As CalneZa.DBDataGridView)
         Dim raw As UInt64
         raw = pot.vettore_visualizzato_get(row, column)
         Dim value As Double

@@ -138,7 +138,7 @@ Partial Friend Class ScreenControlsManager
         Dim headerSize As Integer = 19 * (FontModule.GetScreenFontSize(AppGateway.Forms.frmMDI) / 96)
 
         Dim indirizzo As ULong = ctrl.VarAddressAndSize.VarSource.FullAddressProperty(VarAddressAndSize.AddressType.Memory).ReadOnlyAddressValue
-        Dim dumpGrid As MelriZa.DBDataGridView = dumpControl.MyDump
+        Dim dumpGrid As CalneZa.DBDataGridView = dumpControl.MyDump
 
         ' The width arithmetic below assumes 8 pixels per character, which only fits this
         ' fixed-width font at size 8.
