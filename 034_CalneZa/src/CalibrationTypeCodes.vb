@@ -76,8 +76,10 @@ Public Enum ClassCalibrationSubType As Short
 End Enum
 
 ''' <summary>
-''' Which strip of a map the 2D chart shows (OggettoDescrittoreClass.StripRC): 1 one row (the 2D
-''' view), 2 the row with moves along both axes, 3 one column (Tabella).
+''' Which strip of an array the chart shows (OggettoDescrittoreClass.StripRC), as the editor's
+''' toolbar sets it: 1 a row (BUTTON11, 2D view), 2 rows with moves along both axes (BUTTON12, 3D
+''' view), 3 a column (BUTTON13). A point picked on the chart moves the row for 1 and 2, the
+''' column for 3.
 ''' </summary>
 Public Enum StripRCEnum
     StripRow = 1
