@@ -10,8 +10,6 @@ Public Module CommonModuleAC
     Private Declare Auto Function RegisterWindowMessage Lib "user32" (ByVal lpString As String) As Integer
     Private Declare Function SetThreadExecutionState Lib "kernel32" (ByVal esFlags As UInteger) As UInteger
 
-    Public Const WM_COPYDATA As Integer = &H4A
-
     ''' <summary>
     ''' Ids of the messages the programs exchange. Register_WM_ECTDN_x fills them; each id is the
     ''' one RegisterWindowMessage gives for "EFI_ECTDN_" and the name, the same in every process.

@@ -64,7 +64,7 @@ Namespace PowerAndWindowMessaging
                     DatiCopia.lpData = PuntatoreDati
                     ' Under WM_COPYDATA the receiver may read lpData only while it handles the
                     ' message, so it must copy out anything it keeps.
-                    MessageModule.SuperSendMessageCopy(MsgWindow, CommonModuleAC.WM_COPYDATA, 1001, DatiCopia)
+                    MessageModule.SuperSendMessageCopy(MsgWindow, MessageModule.WM_COPYDATA, 1001, DatiCopia)
 
                 End If
 
@@ -84,7 +84,7 @@ Namespace PowerAndWindowMessaging
                     DatiCopia.cbData = DatiCalibrazione.StructureSize
                     DatiCopia.dwData = IntPtr.Zero
                     DatiCopia.lpData = PuntatoreDati
-                    MessageModule.SuperSendMessageCopy(MsgWindow, CommonModuleAC.WM_COPYDATA, 1001, DatiCopia)
+                    MessageModule.SuperSendMessageCopy(MsgWindow, MessageModule.WM_COPYDATA, 1001, DatiCopia)
 
                 End If
 
@@ -130,7 +130,7 @@ Namespace PowerAndWindowMessaging
                         DatiCopia.cbData = DatiCalibrazione.StructureSize
                         DatiCopia.dwData = IntPtr.Zero
                         DatiCopia.lpData = PuntatoreDati
-                        MessageModule.SuperSendMessageCopy(MsgWindow, CommonModuleAC.WM_COPYDATA, 1301, DatiCopia)
+                        MessageModule.SuperSendMessageCopy(MsgWindow, MessageModule.WM_COPYDATA, 1301, DatiCopia)
 
                     End If
 
@@ -157,7 +157,7 @@ Namespace PowerAndWindowMessaging
                         DatiCopia.cbData = DatiCalibrazione.StructureSize
                         DatiCopia.dwData = IntPtr.Zero
                         DatiCopia.lpData = PuntatoreDati
-                        MessageModule.SuperSendMessageCopy(MsgWindow, CommonModuleAC.WM_COPYDATA, 1301, DatiCopia)
+                        MessageModule.SuperSendMessageCopy(MsgWindow, MessageModule.WM_COPYDATA, 1301, DatiCopia)
 
                     End If
 
