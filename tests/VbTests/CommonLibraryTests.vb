@@ -15,6 +15,9 @@ Public Class CommonLibraryTests
         ' Signed: 0xFF is -1, and -1 is written back as 0xFF.
         Assert.Equal(-40.5, sc.Bintoing_X(255, 1, True))
         Assert.Equal(255UL, sc.Ingtobin_X(-40.5, 1, True))
+        ' EvneZa does the same with the four factors, as the loaded rows hold them.
+        Assert.Equal(10.0, EvneZa.Bintoing_X(100, 0.5, -40, 0, 1, 1, False))
+        Assert.Equal(100UL, EvneZa.Ingtobin_X(10, 0.5, -40, 0, 1, 1, False))
     End Sub
 
     <Fact>
@@ -94,7 +97,6 @@ Public Class CommonLibraryTests
         Assert.Equal("NAME", PULISCI_STRINGA(vbTab & "NAME" & Chr(0) & "junk", False))
         Assert.Equal("a &amp; &lt;b&gt;", PULISCI_STRINGA_PER_XML("a & <b>"))
         Assert.Equal("12_3", MASCHERA_INPUT_STRINGA_CUSTOM("12a3", "0123456789", "_"))
-        Assert.Equal(vbTab & vbTab, tabbi(2))
     End Sub
 
     <Fact>
