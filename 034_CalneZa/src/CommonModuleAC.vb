@@ -7,7 +7,7 @@ Imports System.Runtime.InteropServices
 ''' </summary>
 Public Module CommonModuleAC
 
-    Private Declare Auto Function RegisterWindowMessage Lib "user32" (ByVal lpString As String) As Integer
+    Private Declare Ansi Function RegisterWindowMessage Lib "user32" Alias "RegisterWindowMessageA" (ByVal lpString As String) As Integer
     Private Declare Function SetThreadExecutionState Lib "kernel32" (ByVal esFlags As UInteger) As UInteger
 
     ''' <summary>
