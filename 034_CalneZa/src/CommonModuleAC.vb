@@ -80,11 +80,14 @@ Public Module CommonModuleAC
         Return RegisterWindowMessage("EFI_ECTDN_" & name)
     End Function
 
+    ''' <summary>The name of this program's process, as the debug lines and the log name show it.</summary>
+    Friend ReadOnly CurrentProcessName As String = Process.GetCurrentProcess().ProcessName
+
     ''' <summary>
     ''' Writes one line to the Debug and Trace listeners, stamped with the time and the process.
     ''' </summary>
     Public Sub SuperDebugPrint(ByVal message As String)
-        Dim line As String = Now.ToString("HH:mm:ss.fff") & " [" & Process.GetCurrentProcess().ProcessName & "] " & message
+        Dim line As String = Now.ToString("HH:mm:ss.fff") & " [" & CurrentProcessName & "] " & message
         Trace.WriteLine(line)
     End Sub
 

@@ -71,7 +71,7 @@ Public Module MessageModule
     ''' Appends a line to the program's log in the Logfiles folder; newLog starts the file again.
     ''' </summary>
     Public Sub WriteLog(ByVal message As String, ByVal newLog As Boolean)
-        Dim logFile As String = Directory_Log_File_ECT() & "\" & Process.GetCurrentProcess().ProcessName & ".log"
+        Dim logFile As String = Directory_Log_File_ECT() & "\" & CurrentProcessName & ".log"
         Dim line As String = Now.ToString("yyyy/MM/dd HH:mm:ss.fff") & " " & message & vbCrLf
         Try
             If newLog Then
