@@ -22,6 +22,20 @@ Public NotInheritable Class FileSystem
     End Function
 
     ''' <summary>
+    ''' True when a file can be written in the folder: a probe file is made there and deleted.
+    ''' A missing folder, or one the user may not write in, gives False.
+    ''' </summary>
+    Public Shared Function HasWritePermissionOnDir(ByVal folder As String) As Boolean
+        Dim probe As String = Path.Combine(folder, Guid.NewGuid().ToString("N") & ".tmp")
+        Try
+            File.Create(probe, 1, FileOptions.DeleteOnClose).Dispose()
+            Return True
+        Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is UnauthorizedAccessException OrElse TypeOf ex Is ArgumentException OrElse TypeOf ex Is NotSupportedException
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
     ''' Deletes the files of the ECT temp folder made at or after since, such as those of the
     ''' session that is closing. A file still in use is left.
     ''' </summary>

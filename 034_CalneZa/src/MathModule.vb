@@ -31,9 +31,22 @@ Public Module MathModule
         Return Math.Min(first, second)
     End Function
 
+    Public Function MaxOfDouble(ByVal first As Double, ByVal second As Double) As Double
+        Return Math.Max(first, second)
+    End Function
+
+    Public Function MinOfDouble(ByVal first As Double, ByVal second As Double) As Double
+        Return Math.Min(first, second)
+    End Function
+
     ''' <summary>1 for True, 0 for False.</summary>
     Public Function BoolToInt01(ByVal value As Boolean) As Integer
         Return If(value, 1, 0)
+    End Function
+
+    ''' <summary>False for 0, True for any other value: the reverse of BoolToInt01.</summary>
+    Public Function Int01ToBool(ByVal value As Integer) As Boolean
+        Return value <> 0
     End Function
 
     ''' <summary>1 for True, 0 for False, as the settings store a flag.</summary>
@@ -71,6 +84,14 @@ Public Module MathModule
     ''' </summary>
     Public Sub CONV_COMP2_Limite_con_segno(ByRef value As Double, ByVal fullScale As ULong)
         If value > fullScale \ 2UL Then value = value - (CDbl(fullScale) + 1)
+    End Sub
+
+    ''' <summary>
+    ''' The reverse of CONV_COMP2_Limite_con_segno: a negative value becomes its two's complement
+    ''' in nBytes bytes (up to 7), so -1 with 2 bytes becomes 65535. Other values are kept.
+    ''' </summary>
+    Public Sub CONV_COMP2_INVERSA_seCCA(ByRef value As Long, ByVal nBytes As Integer)
+        If value < 0 AndAlso nBytes < 8 Then value = value + CLng(MAXINTERO(nBytes)) + 1
     End Sub
 
     ''' <summary>The bytes as one unsigned number, the byte at index 0 the least significant.</summary>
