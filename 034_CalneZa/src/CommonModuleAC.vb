@@ -7,10 +7,8 @@ Imports System.Runtime.InteropServices
 ''' </summary>
 Public Module CommonModuleAC
 
-    Private Declare Auto Function RegisterWindowMessage Lib "user32" (ByVal lpString As String) As Integer
+    Private Declare Ansi Function RegisterWindowMessage Lib "user32" Alias "RegisterWindowMessageA" (ByVal lpString As String) As Integer
     Private Declare Function SetThreadExecutionState Lib "kernel32" (ByVal esFlags As UInteger) As UInteger
-
-    Public Const WM_COPYDATA As Integer = &H4A
 
     ''' <summary>
     ''' Ids of the messages the programs exchange. Register_WM_ECTDN_x fills them; each id is the
@@ -82,11 +80,14 @@ Public Module CommonModuleAC
         Return RegisterWindowMessage("EFI_ECTDN_" & name)
     End Function
 
+    ''' <summary>The name of this program's process, as the debug lines and the log name show it.</summary>
+    Friend ReadOnly CurrentProcessName As String = Process.GetCurrentProcess().ProcessName
+
     ''' <summary>
     ''' Writes one line to the Debug and Trace listeners, stamped with the time and the process.
     ''' </summary>
     Public Sub SuperDebugPrint(ByVal message As String)
-        Dim line As String = Now.ToString("HH:mm:ss.fff") & " [" & Process.GetCurrentProcess().ProcessName & "] " & message
+        Dim line As String = Now.ToString("HH:mm:ss.fff") & " [" & CurrentProcessName & "] " & message
         Trace.WriteLine(line)
     End Sub
 
