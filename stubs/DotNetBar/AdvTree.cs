@@ -23,6 +23,8 @@ namespace DevComponents.AdvTree
         public ColumnWidth Width { get; } = new ColumnWidth();
         public int Index { get { return Owner == null ? -1 : Owner.IndexOf(this); } }
         public int DisplayIndex { get; set; } = -1;
+        public bool StretchToFill { get; set; }
+        public bool Editable { get; set; } = true;
         public System.Collections.IComparer SortComparer { get; set; }
         public System.Collections.IComparer SortComparerReverse { get; set; }
         internal ColumnHeaderCollection Owner;

@@ -22,7 +22,9 @@ namespace DevComponents.Instrumentation
         public Color BorderColor { get; set; }
         public int BorderWidth { get; set; }
         public int GradientAngle { get; set; }
+        public GradientFillType GradientFillType { get; set; }
     }
+    public enum GradientFillType { Auto, Angle, StartToEnd, Center, HorizontalCenter, VerticalCenter, None }
 
     public class NamedCollection<T> : Collection<T> where T : GaugeItem
     {

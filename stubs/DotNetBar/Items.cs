@@ -313,6 +313,8 @@ namespace DevComponents.DotNetBar
         public bool ProgressTextVisible { get; set; }
         public string ProgressText { get; set; }
         public Size ProgressBarSize { get; set; }
+        public Color PieBorderDark { get; set; }
+        public Color PieBorderLight { get; set; }
         public void Start() { IsRunning = true; }
         public void Stop() { IsRunning = false; }
     }

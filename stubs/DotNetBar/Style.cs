@@ -236,3 +236,15 @@ namespace DevComponents.DotNetBar.Metro.ColorTables
         public Color BaseColor { get; set; }
     }
 }
+
+namespace DevComponents.DotNetBar.Data
+{
+    /// <summary>Gives the namespace that the parts import (C# needs a type in it); nothing else lives here.</summary>
+    internal static class NamespaceDoc { }
+}
+
+namespace DevComponents.DotNetBar.Menus
+{
+    /// <summary>Gives the namespace that the parts import (C# needs a type in it); nothing else lives here.</summary>
+    internal static class NamespaceDoc { }
+}

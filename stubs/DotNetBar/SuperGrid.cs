@@ -45,10 +45,10 @@ namespace DevComponents.DotNetBar.SuperGrid
         internal void Touch() { SuperGrid?.MarkDirty(); }
     }
 
-    /// <summary>Rows of a panel or row; the indexer hands back the row.</summary>
+    /// <summary>Rows of a panel or row (rows or nested panels); the indexer hands back the element untyped, as callers use either.</summary>
     public class GridItemsCollection : CustomCollection<GridElement>
     {
-        public new GridRow this[int index] { get { return base[index] as GridRow; } set { base[index] = value; } }
+        public new object this[int index] { get { return base[index]; } set { base[index] = (GridElement)value; } }
     }
 
     public abstract class GridContainer : GridElement
@@ -538,6 +538,8 @@ namespace DevComponents.DotNetBar.SuperGrid
         {
             foreach (var e in c.Rows)
             {
+                var nested = e as GridPanel;
+                if (nested != null) { if (nested.Visible && nested.Expanded) foreach (var child in VisibleRows(nested, depth + 1)) yield return child; else Detach(nested); continue; }
                 var r = e as GridRow;
                 if (r == null || !r.Visible || r.IsDeleted) { if (r != null) r.ViewRow = null; continue; }
                 yield return r;
@@ -660,7 +662,11 @@ namespace DevComponents.DotNetBar.SuperGrid
     }
 }
 
-namespace DevComponents.DotNetBar.SuperGrid.Primitives { }
+namespace DevComponents.DotNetBar.SuperGrid.Primitives
+{
+    /// <summary>Gives the namespace that the parts import (C# needs a type in it); nothing else lives here.</summary>
+    internal static class NamespaceDoc { }
+}
 
 namespace DevComponents.DotNetBar.SuperGrid.Style
 {
