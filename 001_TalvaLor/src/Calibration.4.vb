@@ -243,7 +243,7 @@ Partial Public Class Calibration
         ElseIf oggetto_padre = -1 Then
             ' On a formula failure the function returns False, and ScalaturaModificata stays
             ' False.
-            If Not GestoreVariabiliLF.Build().CalcolaFormula(lValoriCalcolatiModificatiConFormule, indriga, ListaVariabiliFormule, _communication.DevIDVAR(BasicCalibrationInfo.Devicename).BytesSingolaVar) Then Exit Function
+            If Not GestoreVariabiliLF.Build().CalcolaFormula(lValoriCalcolatiModificatiConFormule, indriga, ListaVariabiliFormule, lValoriCalcolatiModificatiConFormule.BytesSingolaVar) Then Exit Function
 
         Else
 

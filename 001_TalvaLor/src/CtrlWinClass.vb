@@ -250,7 +250,7 @@ Public Class CtrlWinClass
                 errorcode = DisplayErrorReason.SERVERISLOCKEDBYANOTHERCLIENT
             ElseIf Me.Autorizzato = False Then
                 errorcode = DisplayErrorReason.UNAUTHORIZEDFEATURE
-            ElseIf Me.VarAddressAndSize.VarSource.get_CustomSize(True) <= 0 Or Me.VarAddressAndSize.VarSource.Illeggibile Then
+            ElseIf Me.VarAddressAndSize.VarSource.CustomSize(True) <= 0 Or Me.VarAddressAndSize.VarSource.Illeggibile Then
                 errorcode = DisplayErrorReason.UNKNOWNADDRESS
             ElseIf CanCommunicate(servernode) = False Then 'questa condizione copre la mancata configurazione della variabile anche se non si è connessi al server
                 ' This is the reason reported when none of the earlier causes applies.

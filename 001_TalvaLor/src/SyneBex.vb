@@ -2421,6 +2421,27 @@ Download_From_ECU_Memory_bytes_error:
 
     End Sub
 
+    ''' <summary>
+    ''' Puts the NByte low bytes of Value into Buffer from index 1 (the one-based buffers of the
+    ''' CAN writes), least significant first when lsbmsb is set, most significant first otherwise;
+    ''' StartIndex gets 1. False for a size outside 1..8.
+    ''' </summary>
+    Private Function NETsplitNumberToArrayOfBytes(ByVal Value As ULong, ByVal NByte As Byte, ByRef StartIndex As Integer, ByRef Buffer() As Byte, ByVal lsbmsb As Boolean) As Boolean
+        If NByte < 1 Or NByte > 8 Then Return False
+        StartIndex = 1
+        ReDim Preserve Buffer(NByte)
+        For i As Integer = 0 To NByte - 1
+            Dim b As Byte = CByte((Value >> (8 * i)) And &HFFUL)
+            If lsbmsb Then Buffer(1 + i) = b Else Buffer(NByte - i) = b
+        Next
+        Return True
+    End Function
+
+    ''' <summary>The name this client gives the server for its machine.</summary>
+    Private Function CurrentMachineName() As String
+        Return Environment.MachineName
+    End Function
+
     Public Sub WriteCAN_Hex_versioni(DeviceName As String, AddToWrite As ULong, DataToWriteHexString As String, NByte As Integer, Optional Blocksize As Integer = 4, Optional msPause As Integer = 20)
         Dim StringBuffToWrite() As Byte = ONEBASED_BUFFER_FROM_HEX(DeviceName, DataToWriteHexString, NByte)
         WriteCAN_XBasedBuffer(DeviceName, AddToWrite, StringBuffToWrite, 1, NByte, Blocksize, msPause)
