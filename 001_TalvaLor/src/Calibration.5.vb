@@ -271,8 +271,8 @@ Partial Public Class Calibration
             Dim lunghezza_effettiva As Integer
             If Not OggettoCalCheckSum Is Nothing Then
                 Dim byteCheckSumTemp() As Byte = {}
-                Dim cCheckSum As New BRISATIXCheckSumProvider.CheckSum
-                Dim result As Boolean = cCheckSum.CalculateCheckSum(CType(OggettoCalCheckSum.SubType, BRISATIXCheckSumProvider.CheckSum.CheckSumTypeId), BufferContenenteLaTabella, OggettoCalCheckSum.byte_inizio.QByte, byteCheckSumTemp, lunghezza_effettiva)
+                Dim cCheckSum As New ECTCheckSumProvider.CheckSum
+                Dim result As Boolean = cCheckSum.CalculateCheckSum(CType(OggettoCalCheckSum.SubType, ECTCheckSumProvider.CheckSum.CheckSumTypeId), BufferContenenteLaTabella, OggettoCalCheckSum.byte_inizio.QByte, byteCheckSumTemp, lunghezza_effettiva)
 
                 If result Then
                     Dim LunghezzaCRC As Integer = byteCheckSumTemp.Length

@@ -32,7 +32,7 @@ Partial Public Class Values_Control
     ''' A Dim at class level is Private, so these fields are shared only by the parts of this
     ''' partial class.
     ''' </summary>
-    Dim CheckType() As BRISATIXCheckSumProvider.CheckSum.CheckSumType
+    Dim CheckType() As ECTCheckSumProvider.CheckSum.CheckSumType
     Dim CheckNumber As Integer
 
     ''' <summary>

@@ -538,8 +538,8 @@ Partial Public Class frmReceive
                                 ' and learn changes, so the stored value covers everything written
                                 ' before it.
                                 If MyCheckSumDescrittore IsNot Nothing Then
-                                    Dim ChkSum As New BRISATIXCheckSumProvider.CheckSum
-                                    Dim ResultOk As Boolean = ChkSum.CalculateCheckSum(CType(MyCheckSumDescrittore.SubType, BRISATIXCheckSumProvider.CheckSum.CheckSumTypeId), Buffer, MyCheckSumDescrittore.byte_inizio.QByte, MyDescrittoreCheckSum, CalculatedChecksum)
+                                    Dim ChkSum As New ECTCheckSumProvider.CheckSum
+                                    Dim ResultOk As Boolean = ChkSum.CalculateCheckSum(CType(MyCheckSumDescrittore.SubType, ECTCheckSumProvider.CheckSum.CheckSumTypeId), Buffer, MyCheckSumDescrittore.byte_inizio.QByte, MyDescrittoreCheckSum, CalculatedChecksum)
                                     If ResultOk Then
                                         Dim NumericChekSum As Integer = 0
                                         ' A two-byte result is read low byte first. For example,
