@@ -17,9 +17,7 @@ namespace DevComponents.AdvTree
         public ColumnHeader(string text) { Text = text; }
         public string Name { get; set; }
         public string Text { get; set; }
-        public string DataFieldName { get; set; }
         public bool Visible { get; set; } = true;
-        public bool SortingEnabled { get; set; }
         public ColumnWidth Width { get; } = new ColumnWidth();
         public int Index { get { return Owner == null ? -1 : Owner.IndexOf(this); } }
         public int DisplayIndex { get; set; } = -1;
@@ -59,11 +57,9 @@ namespace DevComponents.AdvTree
         public object DataKey { get; set; }
         public string Tooltip { get; set; }
         public bool Checked { get; set; }
-        public bool CheckBoxVisible { get; set; }
         public bool Editable { get; set; } = true;
         public Image Image { get; set; }
         public DevComponents.DotNetBar.ElementStyle StyleNormal { get; set; }
-        public DevComponents.DotNetBar.ElementStyle StyleSelected { get; set; }
         public DevComponents.DotNetBar.ElementStyle StyleMouseOver { get; set; }
         public Node Parent { get; internal set; }
         public override string ToString() { return text; }
@@ -143,20 +139,14 @@ namespace DevComponents.AdvTree
         public bool Editable { get; set; } = true;
         public bool DragDropEnabled { get; set; } = true;
         public bool Checked { get { return View.Checked; } set { View.Checked = value; } }
-        public bool CheckBoxVisible { get; set; }
         public Image Image { get; set; }
         public int ImageIndex { get { return View.ImageIndex; } set { View.ImageIndex = value; } }
         public DevComponents.DotNetBar.ElementStyle Style { get { return style; } set { style = value; UpdateView(); } }
-        public DevComponents.DotNetBar.ElementStyle StyleSelected { get; set; }
         public DevComponents.DotNetBar.ElementStyle StyleMouseOver { get; set; }
         public string FullPath { get { var tree = TreeControl; string sep = tree == null ? "\\" : tree.PathSeparator; return Parent == null ? Text : Parent.FullPath + sep + Text; } }
         public int Index { get { return Collection == null ? -1 : Collection.IndexOf(this); } }
         public int Level { get { return Parent == null ? 0 : Parent.Level + 1; } }
         public bool IsSelected { get { var t = TreeControl; return t != null && (t.SelectedNode == this || t.SelectedNodes.Contains(this)); } }
-        public bool HasChildNodes { get { return Nodes.Count > 0; } }
-        public Node FirstNode { get { return Nodes.FirstOrDefault(); } }
-        public Node NextNode { get { int i = Index; return Collection != null && i + 1 < Collection.Count ? Collection[i + 1] : null; } }
-        public Node PrevNode { get { int i = Index; return Collection != null && i > 0 ? Collection[i - 1] : null; } }
         public AdvTree TreeControl { get { return View.TreeView as AdvTree; } }
         public void Expand() { View.Expand(); }
         public void ExpandAll() { View.ExpandAll(); }
@@ -164,9 +154,7 @@ namespace DevComponents.AdvTree
         public void Toggle() { View.Toggle(); }
         public void EnsureVisible() { View.EnsureVisible(); }
         public void Remove() { Collection?.Remove(this); }
-        public void SetSelectedCell(Cell cell, eTreeAction action) { }
         public Node Copy() { var n = new Node(); n.Cells.Clear(); foreach (var c in Cells) n.Cells.Add(new Cell(c.Text) { Name = c.Name, Tag = c.Tag }); n.Tag = Tag; n.DataKey = DataKey; n.Name = Name; n.Style = Style; return n; }
-        public Node DeepCopy() { var n = Copy(); foreach (var c in Nodes) n.Nodes.Add(c.DeepCopy()); return n; }
         internal void Detach() { if (Collection != null) Collection.Remove(this); }
         /// <summary>Shows the cells' text (separated when there are columns) and the style's colours.</summary>
         internal virtual void UpdateView()
@@ -182,7 +170,7 @@ namespace DevComponents.AdvTree
         public override string ToString() { return Text; }
     }
 
-    public enum eTreeAction { Code, Mouse, Keyboard, Expand, Collapse }
+    public enum eTreeAction { Code, Mouse, Keyboard }
 
     public class AdvTreeNodeEventArgs : EventArgs
     {
@@ -190,19 +178,7 @@ namespace DevComponents.AdvTree
         public eTreeAction Action { get; }
         public Node Node { get; }
     }
-    public class AdvTreeNodeCancelEventArgs : AdvTreeNodeEventArgs
-    {
-        public AdvTreeNodeCancelEventArgs(eTreeAction action, Node node) : base(action, node) { }
-        public bool Cancel { get; set; }
-    }
-    public class TreeNodeMouseEventArgs : MouseEventArgs
-    {
-        public TreeNodeMouseEventArgs(Node node, MouseButtons button, int clicks, int x, int y) : base(button, clicks, x, y, 0) { Node = node; }
-        public Node Node { get; }
-    }
     public delegate void AdvTreeNodeEventHandler(object sender, AdvTreeNodeEventArgs e);
-    public delegate void AdvTreeNodeCancelEventHandler(object sender, AdvTreeNodeCancelEventArgs e);
-    public delegate void TreeNodeMouseEventHandler(object sender, TreeNodeMouseEventArgs e);
 
     /// <summary>The tree control: its Nodes hold Node objects, each shown by a TreeNode.</summary>
     public class AdvTree : TreeView, ISupportInitialize
@@ -212,19 +188,8 @@ namespace DevComponents.AdvTree
         {
             HideSelection = false;
             nodes = new NodeCollection { View = () => base.Nodes };
-            AfterSelect += (s, e) => AfterNodeSelect?.Invoke(this, new AdvTreeNodeEventArgs(Map(e.Action), e.Node?.Tag as Node));
-            BeforeSelect += (s, e) => { var a = new AdvTreeNodeCancelEventArgs(Map(e.Action), e.Node?.Tag as Node); BeforeNodeSelect?.Invoke(this, a); e.Cancel = a.Cancel; };
-            AfterExpand += (s, e) => AfterExpandNode?.Invoke(this, new AdvTreeNodeEventArgs(eTreeAction.Expand, e.Node?.Tag as Node));
-            AfterCollapse += (s, e) => AfterCollapseNode?.Invoke(this, new AdvTreeNodeEventArgs(eTreeAction.Collapse, e.Node?.Tag as Node));
-            NodeMouseClick += (s, e) => { var n = e.Node?.Tag as Node; NodeClick?.Invoke(this, new TreeNodeMouseEventArgs(n, e.Button, e.Clicks, e.X, e.Y)); };
-            NodeMouseDoubleClick += (s, e) =>
-            {
-                var n = e.Node?.Tag as Node;
-                NodeDoubleClick?.Invoke(this, new TreeNodeMouseEventArgs(n, e.Button, e.Clicks, e.X, e.Y));
-                AfterNodeDoubleClick?.Invoke(this, new AdvTreeNodeEventArgs(eTreeAction.Mouse, n));
-            };
+            NodeMouseDoubleClick += (s, e) => AfterNodeDoubleClick?.Invoke(this, new AdvTreeNodeEventArgs(eTreeAction.Mouse, e.Node?.Tag as Node));
         }
-        static eTreeAction Map(TreeViewAction a) { return a == TreeViewAction.ByMouse ? eTreeAction.Mouse : a == TreeViewAction.ByKeyboard ? eTreeAction.Keyboard : eTreeAction.Code; }
         public new NodeCollection Nodes { get { return nodes; } }
         public new Node SelectedNode { get { return base.SelectedNode?.Tag as Node; } set { base.SelectedNode = value?.View; } }
         public List<Node> SelectedNodes { get { var c = new List<Node>(); var n = SelectedNode; if (n != null) c.Add(n); return c; } }
@@ -238,27 +203,14 @@ namespace DevComponents.AdvTree
         public bool DragDropNodeCopyEnabled { get; set; }
         public eExpandButtonType ExpandButtonType { get; set; }
         public bool GridColumnLines { get; set; }
-        public bool GridRowLines { get; set; }
         public bool MultiSelect { get; set; }
-        public bool CellEdit { get; set; }
         public bool AllowUserToResizeColumns { get; set; }
         public string LicenseKey { get; set; }
-        public eView View { get; set; }
-        public int NodeSpacing { get; set; }
         public void BeginInit() { }
         public void EndInit() { }
         public void ClearAndDisposeAllNodes() { var all = nodes.ToList(); nodes.Clear(); foreach (var n in all) n.Dispose(); }
-        public Node FindNodeByName(string name) { return All(nodes).FirstOrDefault(n => n.Name == name); }
-        public Node FindNodeByText(string text) { return All(nodes).FirstOrDefault(n => n.Text == text); }
-        public Node FindNodeByDataKey(object key) { return All(nodes).FirstOrDefault(n => Equals(n.DataKey, key)); }
         static IEnumerable<Node> All(IEnumerable<Node> list) { foreach (var n in list) { yield return n; foreach (var c in All(n.Nodes)) yield return c; } }
-        public event AdvTreeNodeEventHandler AfterNodeSelect;
-        public event AdvTreeNodeCancelEventHandler BeforeNodeSelect;
-        public event AdvTreeNodeEventHandler AfterExpandNode;
-        public event AdvTreeNodeEventHandler AfterCollapseNode;
         public event AdvTreeNodeEventHandler AfterNodeDoubleClick;
-        public event TreeNodeMouseEventHandler NodeClick;
-        public event TreeNodeMouseEventHandler NodeDoubleClick;
     }
 }
 
@@ -310,12 +262,8 @@ namespace DevComponents.Tree
     public class NodeConnector : Component
     {
         public NodeConnector() { }
-        public NodeConnector(int lineWidth, eNodeConnectorType type) { LineWidth = lineWidth; ConnectorType = type; }
         public int LineWidth { get; set; }
         public Color LineColor { get; set; }
-        public eNodeConnectorType ConnectorType { get; set; }
-        public bool UnderlineNoBorder { get; set; }
-        public int EndCap { get; set; }
     }
 
     public class Cell : DevComponents.AdvTree.Cell
@@ -323,7 +271,6 @@ namespace DevComponents.Tree
         public Cell() { }
         public Cell(string text) : base(text) { }
         public new ElementStyle StyleNormal { get; set; }
-        public new ElementStyle StyleSelected { get; set; }
     }
 
     public class Node : DevComponents.AdvTree.Node
@@ -332,7 +279,6 @@ namespace DevComponents.Tree
         public Node() { }
         public Node(string text) : base(text) { }
         public new ElementStyle Style { get { return style; } set { style = value; UpdateView(); } }
-        public new ElementStyle StyleSelected { get; set; }
         public new ElementStyle StyleMouseOver { get; set; }
         public new TreeGX TreeControl { get { return View.TreeView as TreeGX; } }
         internal override void UpdateView()

@@ -16,20 +16,13 @@ namespace DevComponents.DotNetBar
         public Color TextColor { get { return ForeColor; } set { ForeColor = value; } }
         public List<eShortcut> Shortcuts { get; } = new List<eShortcut>();
         public string Tooltip { get; set; }
-        public eImagePosition ImagePosition { get; set; }
         public bool Checked { get; set; }
         public bool AutoCheckOnClick { get; set; }
         public string OptionGroup { get; set; }
-        public bool SplitButton { get; set; }
         public string Symbol { get; set; }
         public float SymbolSize { get; set; }
-        public Color SymbolColor { get; set; }
-        public bool FocusCuesEnabled { get; set; }
-        public bool AutoExpandOnClick { get; set; }
         public Size ImageFixedSize { get; set; }
-        public int ImageTextSpacing { get; set; }
         public string CommandParameter { get; set; }
-        public bool PulseSpeed { get; set; }
         public SubItemsCollection SubItems { get; } = new SubItemsCollection();
         protected override void OnClick(EventArgs e) { if (AutoCheckOnClick) Checked = !Checked; base.OnClick(e); }
     }
@@ -41,20 +34,15 @@ namespace DevComponents.DotNetBar
         public StringAlignment TextAlignment { get { return Align(TextAlign, true); } set { TextAlign = Compose(value, Align(TextAlign, false)); } }
         public StringAlignment TextLineAlignment { get { return Align(TextAlign, false); } set { TextAlign = Compose(Align(TextAlign, true), value); } }
         public bool WordWrap { get; set; }
-        public bool SingleLineColor { get; set; }
         public int PaddingLeft { get { return Padding.Left; } set { Padding = new Padding(value, Padding.Top, Padding.Right, Padding.Bottom); } }
         public int PaddingRight { get { return Padding.Right; } set { Padding = new Padding(Padding.Left, Padding.Top, value, Padding.Bottom); } }
         public int PaddingTop { get { return Padding.Top; } set { Padding = new Padding(Padding.Left, value, Padding.Right, Padding.Bottom); } }
         public int PaddingBottom { get { return Padding.Bottom; } set { Padding = new Padding(Padding.Left, Padding.Top, Padding.Right, value); } }
         public string Symbol { get; set; }
         public float SymbolSize { get; set; }
-        public Color SymbolColor { get; set; }
-        public eImagePosition ImagePosition { get; set; }
-        public bool ShowFocusRectangle { get; set; }
         public eDotNetBarStyle Style { get; set; }
         public Color BorderColor { get; set; }
         public eBorderSide BorderSide { get; set; }
-        public eBorderType BorderType { get; set; }
         public bool AntiAlias { get; set; }
         static StringAlignment Align(ContentAlignment a, bool horizontal)
         {
@@ -80,12 +68,8 @@ namespace DevComponents.DotNetBar
         public Color CanvasColor { get; set; }
         public Color DisabledBackColor { get; set; }
         public bool AntiAlias { get; set; }
-        public bool ShowFocusRectangle { get; set; }
         [Browsable(true), EditorBrowsable(EditorBrowsableState.Always), DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         public override string Text { get { return base.Text; } set { base.Text = value; Invalidate(); } }
-        public void ApplyLabelStyle() { }
-        public void ApplyButtonStyle() { }
-        public void ApplyPanelStyle() { }
         public void RecalcLayout() { PerformLayout(); }
         protected override void OnPaintBackground(PaintEventArgs e)
         {
@@ -158,21 +142,10 @@ namespace DevComponents.DotNetBar
         public eColorSchemePart HotGripLightColorSchemePart { get; set; }
     }
 
-    public class Office2007Form : Form
+    public class RibbonForm : Form
     {
         public bool EnableGlass { get; set; }
         public string TitleText { get { return Text; } set { Text = value; } }
-        public Font CaptionFont { get; set; }
-        public bool RenderFormIcon { get; set; } = true;
-        public bool RenderFormText { get; set; } = true;
-        public bool EnableCustomStyle { get; set; }
-        public bool CloseBoxVisible { get { return ControlBox; } set { ControlBox = value; } }
-        public bool FormStyleManagerControlled { get; set; }
-    }
-
-    public class RibbonForm : Office2007Form
-    {
-        public bool EnableCustomStyleResize { get; set; }
     }
 
     public class RibbonPanel : PanelEx
@@ -310,11 +283,7 @@ namespace DevComponents.DotNetBar
         public TabItem SelectedTab { get { return SelectedItem as TabItem; } set { SelectedItem = value; } }
         public int SelectedTabIndex { get { return SelectedItem == null ? -1 : tabs.IndexOf(SelectedItem); } set { if (value >= 0 && value < tabs.Count) SelectedItem = tabs[value]; } }
         public eTabLayoutType TabLayoutType { get; set; }
-        public eTabStripAlignment TabAlignment { get; set; }
-        public eTabStripStyle TabStyle { get; set; }
         public ColorScheme ColorScheme { get; set; } = new ColorScheme();
-        public bool ThemeAware { get; set; }
-        public bool FixedTabSize { get; set; }
         public ImageList ImageList { get; set; }
         public event TabStripTabChangedEventHandler SelectedTabChanged;
         protected override void OnSelectedItemChanged(BaseItem oldItem, BaseItem newItem, eEventSource source)
@@ -343,11 +312,6 @@ namespace DevComponents.DotNetBar
         public BaseItem Parent { get; }
         public BaseItem Item { get; }
     }
-    public class SuperTabStripTabItemCloseEventArgs : CancelEventArgs
-    {
-        public SuperTabStripTabItemCloseEventArgs(BaseItem tab) { Tab = tab; }
-        public BaseItem Tab { get; }
-    }
 
     public class SuperTabItem : BaseItem
     {
@@ -357,7 +321,6 @@ namespace DevComponents.DotNetBar
         public eTabItemColor PredefinedColor { get; set; }
         public Font TabFont { get { return ToolItem.Font; } set { if (value != null) ToolItem.Font = value; } }
         public Font SelectedTabFont { get; set; }
-        public bool CloseButtonVisible { get; set; }
         public Icon Icon { get; set; }
         public event EventHandler DoubleClick;
         public bool IsSelected { get { return ((ToolStripButton)ToolItem).Checked; } }
@@ -380,8 +343,6 @@ namespace DevComponents.DotNetBar
     {
         internal override ToolStripItem CreateToolItem() { return null; }
         public bool AutoHide { get; set; }
-        public bool ShowTabsOnly { get; set; }
-        public bool ShowImages { get; set; }
     }
 
     public class SuperTabStrip : TabHost
@@ -399,19 +360,14 @@ namespace DevComponents.DotNetBar
         public event EventHandler<SuperTabStripSelectedTabChangedEventArgs> SelectedTabChanged;
         public event EventHandler<ItemRemovedEventArgs> ItemRemoved;
         public event EventHandler ItemClick;
-        public event EventHandler<SuperTabStripTabItemCloseEventArgs> TabItemClose;
         protected override void OnSelectedItemChanged(BaseItem oldItem, BaseItem newItem, eEventSource source)
         {
             if (source != eEventSource.Code) ItemClick?.Invoke(newItem, EventArgs.Empty);
             SelectedTabChanged?.Invoke(this, new SuperTabStripSelectedTabChangedEventArgs(oldItem, newItem, source));
         }
         public bool SelectNextTab() { int i = SelectedTabIndex + 1; if (i >= tabs.Count) return false; SelectedTabIndex = i; return true; }
-        public bool SelectPreviousTab() { int i = SelectedTabIndex - 1; if (i < 0) return false; SelectedTabIndex = i; return true; }
         public void CloseTab(BaseItem tab)
         {
-            var e = new SuperTabStripTabItemCloseEventArgs(tab);
-            TabItemClose?.Invoke(this, e);
-            if (e.Cancel) return;
             tabs.Remove(tab);
             ItemRemoved?.Invoke(this, new ItemRemovedEventArgs(null, tab));
         }
@@ -427,10 +383,7 @@ namespace DevComponents.DotNetBar
         public SuperTabItem SelectedTab { get { return SelectedItem as SuperTabItem; } set { SelectedItem = value; } }
         public int SelectedTabIndex { get { return SelectedItem == null ? -1 : tabs.IndexOf(SelectedItem); } set { if (value >= 0 && value < tabs.Count) SelectedItem = tabs[value]; } }
         public SuperTabControlBox ControlBox { get; } = new SuperTabControlBox();
-        public eTabStripAlignment TabAlignment { get; set; }
-        public eTabStripStyle TabStyle { get; set; }
         public event EventHandler<SuperTabStripSelectedTabChangedEventArgs> SelectedTabChanged;
-        public event EventHandler<SuperTabStripTabItemCloseEventArgs> TabItemClose;
         protected override void OnSelectedItemChanged(BaseItem oldItem, BaseItem newItem, eEventSource source)
         { SelectedTabChanged?.Invoke(this, new SuperTabStripSelectedTabChangedEventArgs(oldItem, newItem, source)); }
         public SuperTabItem CreateTab(string text)
@@ -441,14 +394,6 @@ namespace DevComponents.DotNetBar
             Controls.Add(panel);
             tabs.Add(tab);
             return tab;
-        }
-        public void CloseTab(SuperTabItem tab)
-        {
-            var e = new SuperTabStripTabItemCloseEventArgs(tab);
-            TabItemClose?.Invoke(this, e);
-            if (e.Cancel) return;
-            tabs.Remove(tab);
-            if (tab.AttachedControl != null) Controls.Remove(tab.AttachedControl);
         }
     }
 
@@ -482,10 +427,7 @@ namespace DevComponents.DotNetBar
             get { return ((ToolStripButton)ToolItem).Checked; }
             set { var host = ContainerControl as Control; var r = host == null ? null : host.Parent as RibbonControl; if (value && r != null) r.SelectedRibbonTabItem = this; else ((ToolStripButton)ToolItem).Checked = value; }
         }
-        public eRibbonTabColor PredefinedColor { get; set; }
-        public string KeyTips { get; set; }
     }
-    public enum eRibbonTabColor { Default, Blue, Yellow, Green, Orange, Purple, Magenta }
 
     public class RibbonControl : TabHost
     {
@@ -494,7 +436,6 @@ namespace DevComponents.DotNetBar
         protected override SubItemsCollection HostItems { get { return items; } }
         protected override Control PanelOf(BaseItem item) { var t = item as RibbonTabItem; return t == null ? null : t.Panel; }
         public SubItemsCollection Items { get { return items; } }
-        public SubItemsCollection QuickToolbarItems { get; } = new SubItemsCollection();
         public List<BaseItem> QatFrequentCommands { get; } = new List<BaseItem>();
         public RibbonTabItem SelectedRibbonTabItem { get { return SelectedItem as RibbonTabItem; } set { SelectedItem = value; } }
         public RibbonSystemText SystemText { get; } = new RibbonSystemText();
@@ -503,12 +444,6 @@ namespace DevComponents.DotNetBar
         public Font KeyTipsFont { get; set; }
         public int TabGroupHeight { get; set; }
         public bool Expanded { get; set; } = true;
-        public bool AutoExpand { get; set; }
-        public bool CaptionVisible { get; set; }
-        public bool MdiSystemItemVisible { get; set; }
-        public ContextMenuBar GlobalContextMenuBar { get; set; }
-        public event EventHandler SelectedRibbonTabChanged;
-        protected override void OnSelectedItemChanged(BaseItem oldItem, BaseItem newItem, eEventSource source) { SelectedRibbonTabChanged?.Invoke(this, EventArgs.Empty); }
     }
 
     /// <summary>A ribbon group: its items on a tool strip, titled by Text.</summary>
@@ -520,10 +455,6 @@ namespace DevComponents.DotNetBar
         public bool TitleVisible { get; set; } = true;
         public bool AutoOverflowEnabled { get; set; }
         public bool DragDropSupport { get; set; }
-        public bool ResizeItemsToFit { get; set; }
-        public bool OverflowButtonVisible { get; set; }
-        public Image OverflowButtonImage { get; set; }
-        public event EventHandler LaunchDialog;
     }
 
     public class DockTabChangeEventArgs : EventArgs
@@ -537,10 +468,8 @@ namespace DevComponents.DotNetBar
         public DockTabClosingEventArgs(DockContainerItem item) { DockContainerItem = item; }
         public DockContainerItem DockContainerItem { get; }
         public bool Cancel { get; set; }
-        public bool RemoveDockTab { get; set; } = true;
     }
     public delegate void DockTabChangeEventHandler(object sender, DockTabChangeEventArgs e);
-    public delegate void DockTabClosingEventHandler(object sender, DockTabClosingEventArgs e);
 
     /// <summary>A document tab of a Bar: its Control fills the bar when the tab is selected.</summary>
     public class DockContainerItem : BaseItem
@@ -552,15 +481,9 @@ namespace DevComponents.DotNetBar
         public Control Control { get; set; }
         public Icon Icon { get; set; }
         public Size MinimumSize { get; set; }
-        public eTabItemColor PredefinedTabColor { get; set; }
         public bool Selected { get { return ((ToolStripButton)ToolItem).Checked; } set { var bar = ContainerControl?.Parent as Bar; if (value && bar != null) bar.SelectedDockTab = ParentCollection?.IndexOf(this) ?? -1; } }
     }
 
-    public class PanelDockContainer : PanelEx
-    {
-        public PanelDockContainer() { Dock = DockStyle.Fill; }
-        public DockContainerItem DockContainerItem { get; set; }
-    }
 
     /// <summary>A tool bar; when it holds DockContainerItems it works as a tabbed document bar.</summary>
     public class Bar : TabHost
@@ -572,16 +495,11 @@ namespace DevComponents.DotNetBar
         protected override Control PanelOf(BaseItem item) { var d = item as DockContainerItem; return d == null ? null : d.Control; }
         public SubItemsCollection Items { get { return items; } }
         public event DockTabChangeEventHandler DockTabChange;
-        public event DockTabClosingEventHandler DockTabClosing;
         protected override void OnSelectedItemChanged(BaseItem oldItem, BaseItem newItem, eEventSource source) { DockTabChange?.Invoke(this, new DockTabChangeEventArgs(oldItem, newItem)); }
         public int SelectedDockTab { get { return SelectedItem == null ? -1 : items.IndexOf(SelectedItem); } set { if (value >= 0 && value < items.Count) SelectedItem = items[value]; } }
-        public BaseItem SelectedDockContainerItem { get { return SelectedItem; } set { SelectedItem = value; } }
         public void CloseDockTab(DockContainerItem item)
         {
             if (item == null) return;
-            var e = new DockTabClosingEventArgs(item);
-            DockTabClosing?.Invoke(this, e);
-            if (e.Cancel || !e.RemoveDockTab) return;
             if (item.Control != null && item.Control.Parent == this) Controls.Remove(item.Control);
             items.Remove(item);
         }
@@ -594,67 +512,20 @@ namespace DevComponents.DotNetBar
         public bool CanDockRight { get; set; }
         public bool CanDockTab { get; set; }
         public bool CanDockTop { get; set; }
-        public bool CanDockDocument { get; set; }
         public bool CanMaximizeFloating { get; set; }
         public bool CanMove { get; set; }
         public bool CanUndock { get; set; }
-        public bool CanHide { get; set; }
-        public bool CloseSingleTab { get; set; }
         public ColorScheme ColorScheme { get; set; } = new ColorScheme();
         public eDockSide DockSide { get; set; }
         public eDoubleClickBarBehavior DoubleClickBehavior { get; set; }
         public bool IsMaximized { get; set; }
         public bool Stretch { get; set; }
-        public bool RoundCorners { get; set; }
         public int ItemSpacing { get; set; }
-        public eBarType BarType { get; set; }
-        public eLayoutType LayoutType { get; set; }
-        public eGrabHandleStyle GrabHandleStyle { get; set; }
         public bool MenuBar { get; set; }
-        public bool TabNavigation { get; set; }
-        public eTabStripStyle DockTabStripStyle { get; set; }
-        public bool AlwaysDisplayDockTab { get; set; }
-        public bool AccessibleDescriptionDockTab { get; set; }
-        public Image BackgroundImage2 { get; set; }
-        public bool SaveLayoutChanges { get; set; }
-        public bool WrapItemsDock { get; set; }
-        public bool WrapItemsFloat { get; set; }
-        public bool DisplayMoreItemsOnMenu { get; set; }
         public int DockLine { get; set; }
-        public int DockOffset { get; set; }
-        public int DockTabAlignment { get; set; }
-        public bool FadeEffect { get; set; }
-        public bool SingleLineColor { get; set; }
         public bool PaddingLeft { get; set; }
     }
-    public enum eGrabHandleStyle { None, Single, Double, Office2003, Office2007, Caption }
 
-    /// <summary>A context-menu holder: its ButtonItems pop up as context menus.</summary>
-    public class ContextMenuBar : Component
-    {
-        public ContextMenuBar() { }
-        public ContextMenuBar(IContainer container) { container?.Add(this); }
-        public SubItemsCollection Items { get; } = new SubItemsCollection();
-        public eDotNetBarStyle Style { get; set; }
-        public bool AntiAlias { get; set; }
-        public Font Font { get; set; }
-        public string Name { get; set; }
-        public int TabIndex { get; set; }
-        public Point Location { get; set; }
-        public Size Size { get; set; }
-        public bool TabStop { get; set; }
-        public string Text { get; set; }
-        public string LicenseKey { get; set; }
-        readonly Dictionary<Control, BaseItem> menus = new Dictionary<Control, BaseItem>();
-        public BaseItem GetContextMenuEx(Control c) { BaseItem i; menus.TryGetValue(c, out i); return i; }
-        public void SetContextMenuEx(Control c, BaseItem item)
-        {
-            menus[c] = item;
-            var strip = new ContextMenuStrip();
-            strip.Opening += (s, e) => { strip.Items.Clear(); SubItemsCollection.Fill(strip.Items, item.SubItems); };
-            c.ContextMenuStrip = strip;
-        }
-    }
 
     public class NavigationPanePanel : PanelEx
     {
@@ -679,7 +550,6 @@ namespace DevComponents.DotNetBar
         protected override void OnControlAdded(ControlEventArgs e) { base.OnControlAdded(e); if (TitlePanel != null) TitlePanel.SendToBack(); Header.SendToBack(); }
         public SubItemsCollection Items { get { return items; } }
         public PanelEx TitlePanel { get; private set; }
-        public ButtonItem CheckedButton { get { return SelectedItem as ButtonItem; } }
         public bool CanCollapse { get; set; }
         public bool Expanded { get; set; } = true;
         public bool ConfigureAddRemoveVisible { get; set; }
@@ -689,18 +559,13 @@ namespace DevComponents.DotNetBar
         public int ItemPaddingBottom { get; set; }
         public int ItemPaddingTop { get; set; }
         public int NavigationBarHeight { get { return Header.Height; } set { } }
-        public event EventHandler PanelChanged;
-        protected override void OnSelectedItemChanged(BaseItem oldItem, BaseItem newItem, eEventSource source) { if (TitlePanel != null && newItem != null) TitlePanel.Text = newItem.Text; PanelChanged?.Invoke(this, EventArgs.Empty); }
+        protected override void OnSelectedItemChanged(BaseItem oldItem, BaseItem newItem, eEventSource source) { if (TitlePanel != null && newItem != null) TitlePanel.Text = newItem.Text; }
     }
 
     public class VScrollBarAdv : VScrollBar
     {
         public eDotNetBarStyle Style { get; set; }
         public bool Appearance { get; set; }
-    }
-    public class HScrollBarAdv : HScrollBar
-    {
-        public eDotNetBarStyle Style { get; set; }
     }
 
     public class CancelIntValueEventArgs : CancelEventArgs
@@ -716,13 +581,6 @@ namespace DevComponents.DotNetBar.Metro
 {
     public class MetroForm : Form
     {
-        public bool RenderFormIcon { get; set; } = true;
-        public bool RenderFormText { get; set; } = true;
-        public bool CloseBoxVisible { get { return ControlBox; } set { ControlBox = value; } }
-        public bool BorderThickness { get; set; }
-        public bool ShowCaption { get; set; } = true;
         public string TitleText { get { return Text; } set { Text = value; } }
-        public Font CaptionFont { get; set; }
-        public bool FormStyleManagerControlled { get; set; }
     }
 }

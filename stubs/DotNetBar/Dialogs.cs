@@ -20,7 +20,7 @@ namespace DevComponents.DotNetBar
         public TaskDialogInfo(string title, eTaskDialogIcon icon, string header, string text, eTaskDialogButton buttons, eTaskDialogButton defaultButton)
             : this(title, icon, header, text, buttons) { DefaultButton = defaultButton; }
         public TaskDialogInfo(string title, eTaskDialogIcon icon, string header, string text, eTaskDialogButton buttons, eTaskDialogBackgroundColor color)
-            : this(title, icon, header, text, buttons) { DialogColor = color; }
+            : this(title, icon, header, text, buttons) { }
         public string Title { get; set; }
         public string Header { get; set; }
         public string Text { get; set; }
@@ -28,7 +28,6 @@ namespace DevComponents.DotNetBar
         public eTaskDialogIcon Icon { get; set; }
         public eTaskDialogButton DialogButtons { get; set; }
         public eTaskDialogButton DefaultButton { get; set; }
-        public eTaskDialogBackgroundColor DialogColor { get; set; }
         public bool TopMost { get; set; }
     }
 
@@ -71,7 +70,6 @@ namespace DevComponents.DotNetBar
     public static class MessageBoxEx
     {
         public static bool EnableGlass { get; set; }
-        public static bool UseSystemLocalizedString { get; set; }
         public static DialogResult Show(string text) { return MessageBox.Show(text); }
         public static DialogResult Show(string text, string caption) { return MessageBox.Show(text, caption); }
         public static DialogResult Show(string text, string caption, MessageBoxButtons buttons) { return MessageBox.Show(text, caption, buttons); }
@@ -91,10 +89,7 @@ namespace DevComponents.DotNetBar
         public static Color ToastBackColor { get; set; } = SystemColors.Info;
         public static Color ToastForeColor { get; set; } = SystemColors.InfoText;
         public static Font ToastFont { get; set; }
-        public static int DefaultTimeoutInterval { get; set; } = 3000;
 
-        public static void Show(Control parent, string message) { Show(parent, message, null, DefaultTimeoutInterval, eToastGlowColor.None, eToastPosition.BottomCenter); }
-        public static void Show(Control parent, string message, int timeoutInterval) { Show(parent, message, null, timeoutInterval, eToastGlowColor.None, eToastPosition.BottomCenter); }
         public static void Show(Control parent, string message, Image image, int timeoutInterval, eToastGlowColor glowColor, eToastPosition position)
         {
             if (parent == null || parent.IsDisposed) return;

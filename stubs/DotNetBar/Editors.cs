@@ -7,21 +7,17 @@ using System.Windows.Forms;
 
 namespace DevComponents.DotNetBar.Controls
 {
-    public enum eCheckBoxStyle { CheckBox, RadioButton }
 
     public class CheckBoxX : CheckBox
     {
         public CheckBoxX() { }
         public ElementStyle BackgroundStyle { get; } = new ElementStyle();
         public eDotNetBarStyle Style { get; set; }
-        public eCheckBoxStyle CheckBoxStyle { get; set; }
         public object CheckValue { get { return Checked ? CheckValueChecked : CheckValueUnchecked; } set { Checked = Equals(value, CheckValueChecked) || (value is bool && (bool)value); } }
         public object CheckValueChecked { get; set; } = "Y";
         public object CheckValueUnchecked { get; set; } = "N";
-        public object CheckValueIndeterminate { get; set; }
         public bool TextVisible { get; set; } = true;
         public Color TextColor { get { return ForeColor; } set { ForeColor = value; } }
-        public bool EnableMarkup { get; set; }
         public void RecalcLayout() { PerformLayout(); }
     }
 
@@ -31,14 +27,7 @@ namespace DevComponents.DotNetBar.Controls
         public ElementStyle Border { get; } = new ElementStyle();
         public ElementStyle BackgroundStyle { get { return Border; } }
         public bool PreventEnterBeep { get; set; }
-        public string WatermarkText { get; set; }
         public Color WatermarkColor { get; set; }
-        public Font WatermarkFont { get; set; }
-        public bool WatermarkEnabled { get; set; }
-        public InputButtonSettings ButtonCustom { get; } = new InputButtonSettings();
-        public InputButtonSettings ButtonCustom2 { get; } = new InputButtonSettings();
-        public bool FocusHighlightEnabled { get; set; }
-        public Color FocusHighlightColor { get; set; }
         protected override void OnKeyPress(KeyPressEventArgs e) { if (PreventEnterBeep && e.KeyChar == '\r') e.Handled = true; base.OnKeyPress(e); }
     }
 
@@ -46,10 +35,6 @@ namespace DevComponents.DotNetBar.Controls
     {
         public ComboBoxEx() { }
         public eDotNetBarStyle Style { get; set; }
-        public string WatermarkText { get; set; }
-        public bool DisableInternalDrawing { get; set; }
-        public bool FocusCuesEnabled { get; set; }
-        public bool RenderBorder { get; set; }
         public ElementStyle BackgroundStyle { get; } = new ElementStyle();
         protected override void OnDrawItem(DrawItemEventArgs e)
         {
@@ -75,9 +60,6 @@ namespace DevComponents.DotNetBar.Controls
         public eDotNetBarStyle ColorSchemeStyle { get; set; }
         public Color CanvasColor { get; set; }
         public Color DisabledBackColor { get; set; }
-        public bool DrawTitleBox { get; set; } = true;
-        public Image TitleImage { get; set; }
-        public bool IsShadowEnabled { get; set; }
         [Browsable(true), EditorBrowsable(EditorBrowsableState.Always), DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         public override string Text { get { return base.Text; } set { base.Text = value; Invalidate(); } }
         protected override void OnPaint(PaintEventArgs e)
@@ -95,10 +77,6 @@ namespace DevComponents.DotNetBar.Controls
     public class DataGridViewX : DataGridView
     {
         public DataGridViewX() { }
-        public bool HighlightSelectedColumnHeaders { get; set; }
-        public bool SelectAllSignVisible { get; set; }
-        public bool PaintEnhancedSelection { get; set; }
-        public bool UseCustomBackgroundColor { get; set; }
         public eDotNetBarStyle Style { get; set; }
     }
 
@@ -131,23 +109,17 @@ namespace DevComponents.DotNetBar.Controls
         public int Step { get { return bar.SmallChange; } set { bar.SmallChange = value; } }
         public bool LabelVisible { get; set; }
         public int LabelWidth { get; set; }
-        public eSliderLabelPosition LabelPosition { get; set; }
         public ElementStyle BackgroundStyle { get; } = new ElementStyle();
         public eDotNetBarStyle Style { get; set; }
         public event EventHandler ValueChanged;
         public event CancelIntValueEventHandler ValueChanging;
     }
-    public enum eSliderLabelPosition { Left, Right, Top, Bottom }
 
     public class ProgressBarX : ProgressBar
     {
         public ElementStyle BackgroundStyle { get; } = new ElementStyle();
         public bool TextVisible { get; set; }
-        public eProgressItemType ProgressType { get { return Style == ProgressBarStyle.Marquee ? eProgressItemType.Marquee : eProgressItemType.Standard; } set { Style = value == eProgressItemType.Marquee ? ProgressBarStyle.Marquee : ProgressBarStyle.Continuous; } }
-        public eProgressBarItemColor ColorTable { get; set; }
     }
-    public enum eProgressItemType { Standard, Marquee }
-    public enum eProgressBarItemColor { Normal, Paused, Error }
 }
 
 namespace DevComponents.Editors
@@ -174,24 +146,18 @@ namespace DevComponents.Editors
     {
         public IntegerInput() { Minimum = int.MinValue; Maximum = int.MaxValue; }
         public new int Value { get { return (int)base.Value; } set { base.Value = Math.Max(Minimum, Math.Min(Maximum, value)); } }
-        public object ValueObject { get { return Value; } set { Value = Convert.ToInt32(value); } }
         public int MinValue { get { return (int)Minimum; } set { Minimum = value; } }
         public int MaxValue { get { return (int)Maximum; } set { Maximum = value; } }
         public new int Increment { get { return (int)base.Increment; } set { base.Increment = value; } }
         public bool ShowUpDown { get; set; }
         public string DisplayFormat { get; set; }
         public bool FreeTextEntryMode { get; set; }
-        public bool AllowEmptyState { get; set; }
         public bool AutoOverwrite { get; set; }
         public eTriggerType ValueChangedTrigger { get; set; }
-        public string WatermarkText { get; set; }
         public DevComponents.DotNetBar.ElementStyle BackgroundStyle { get; } = new DevComponents.DotNetBar.ElementStyle();
         public DevComponents.DotNetBar.InputButtonSettings ButtonFreeText { get; } = new DevComponents.DotNetBar.InputButtonSettings();
         public DevComponents.DotNetBar.InputButtonSettings ButtonClear { get; } = new DevComponents.DotNetBar.InputButtonSettings();
-        public DevComponents.DotNetBar.InputButtonSettings ButtonCalculator { get; } = new DevComponents.DotNetBar.InputButtonSettings();
-        public DevComponents.DotNetBar.InputButtonSettings ButtonCustom { get; } = new DevComponents.DotNetBar.InputButtonSettings();
         public DevComponents.DotNetBar.eDotNetBarStyle Style { get; set; }
-        public bool IsEmpty { get { return string.IsNullOrEmpty(Text); } }
     }
 
     /// <summary>A decimal number box on NumericUpDown; DisplayFormat sets the decimals shown.</summary>
@@ -200,7 +166,6 @@ namespace DevComponents.Editors
         string format;
         public DoubleInput() { Minimum = decimal.MinValue; Maximum = decimal.MaxValue; DecimalPlaces = 2; }
         public new double Value { get { return (double)base.Value; } set { base.Value = Math.Max(Minimum, Math.Min(Maximum, ToDecimal(value))); } }
-        public object ValueObject { get { return Value; } set { Value = Convert.ToDouble(value); } }
         public double MinValue { get { return (double)Minimum; } set { Minimum = ToDecimal(value); } }
         public double MaxValue { get { return (double)Maximum; } set { Maximum = ToDecimal(value); } }
         public new double Increment { get { return (double)base.Increment; } set { base.Increment = ToDecimal(value); } }
@@ -211,16 +176,12 @@ namespace DevComponents.Editors
         }
         public bool ShowUpDown { get; set; }
         public bool FreeTextEntryMode { get; set; }
-        public bool AllowEmptyState { get; set; }
         public bool AutoOverwrite { get; set; }
         public eTriggerType ValueChangedTrigger { get; set; }
-        public string WatermarkText { get; set; }
         public DevComponents.DotNetBar.ElementStyle BackgroundStyle { get; } = new DevComponents.DotNetBar.ElementStyle();
         public DevComponents.DotNetBar.InputButtonSettings ButtonFreeText { get; } = new DevComponents.DotNetBar.InputButtonSettings();
         public DevComponents.DotNetBar.InputButtonSettings ButtonClear { get; } = new DevComponents.DotNetBar.InputButtonSettings();
-        public DevComponents.DotNetBar.InputButtonSettings ButtonCalculator { get; } = new DevComponents.DotNetBar.InputButtonSettings();
         public DevComponents.DotNetBar.eDotNetBarStyle Style { get; set; }
-        public bool IsEmpty { get { return string.IsNullOrEmpty(Text); } }
         static decimal ToDecimal(double v) { return v >= (double)decimal.MaxValue ? decimal.MaxValue : v <= (double)decimal.MinValue ? decimal.MinValue : (decimal)v; }
     }
 
@@ -229,12 +190,9 @@ namespace DevComponents.Editors
     {
         public string Value { get { return Text; } set { Text = value ?? ""; ValueChanged?.Invoke(this, EventArgs.Empty); } }
         public bool AutoOverwrite { get; set; }
-        public bool AllowEmptyState { get; set; } = true;
-        public bool IsEmpty { get { return string.IsNullOrEmpty(Text); } }
         public DevComponents.DotNetBar.ElementStyle BackgroundStyle { get; } = new DevComponents.DotNetBar.ElementStyle();
         public DevComponents.DotNetBar.InputButtonSettings ButtonFreeText { get; } = new DevComponents.DotNetBar.InputButtonSettings();
         public DevComponents.DotNetBar.InputButtonSettings ButtonClear { get; } = new DevComponents.DotNetBar.InputButtonSettings();
-        public DevComponents.DotNetBar.InputButtonSettings ButtonDropDown { get; } = new DevComponents.DotNetBar.InputButtonSettings();
         public DevComponents.DotNetBar.eDotNetBarStyle Style { get; set; }
         public event EventHandler ValueChanged;
         public void BeginInit() { }
@@ -247,13 +205,9 @@ namespace DevComponents.Editors.DateTimeAdv
     public class DateTimeInput : DateTimePicker, ISupportInitialize
     {
         public DevComponents.DotNetBar.ElementStyle BackgroundStyle { get; } = new DevComponents.DotNetBar.ElementStyle();
-        public DevComponents.DotNetBar.InputButtonSettings ButtonDropDown { get; } = new DevComponents.DotNetBar.InputButtonSettings();
         public DevComponents.DotNetBar.InputButtonSettings ButtonFreeText { get; } = new DevComponents.DotNetBar.InputButtonSettings();
         public DevComponents.DotNetBar.eDotNetBarStyle Style { get; set; }
-        public bool IsInputReadOnly { get; set; }
-        public eDateTimePickerFormat DisplayFormat { get; set; }
         public void BeginInit() { }
         public void EndInit() { }
     }
-    public enum eDateTimePickerFormat { Short, Long, ShortTime, LongTime, Custom }
 }

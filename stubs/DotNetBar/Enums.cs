@@ -21,33 +21,21 @@ namespace DevComponents.DotNetBar
     public enum eTabItemColor { Default, Blue, Yellow, Green, Red, Purple, Cyan, Orange, Magenta }
     public enum eTabLayoutType { FitContainer, FixedWithNavigationBox, MultilineNoNavigationBox, MultilineWithNavigationBox }
     public enum eTooltipColor { Default, Blue, Yellow, Green, Red, Magenta, BlueMist, Lemon, Apple, Silver, Gray, Office2003, System }
-    public enum eBarType { Toolbar, StatusBar, MenuBar, DockWindow }
-    public enum eLayoutType { Horizontal, Vertical, TaskList, DockContainer }
-    public enum eImagePosition { Left, Right, Top, Bottom }
-    public enum eTabStripAlignment { Top, Bottom, Left, Right }
-    public enum eTabStripStyle { Flat, Office2003, OneNote, VS2005, Office2007Document, Office2007Dock, SimulatedTheme, Metro }
-    public enum eBackgroundImagePosition { Stretch, Center, Tile, TopLeft, TopRight, BottomLeft, BottomRight }
-    public enum eGradientType { Linear, Radial }
-    public enum eWizardButtonState { Auto, True, False }
 }
 
 namespace DevComponents.DotNetBar.Layout
 {
     public enum eLayoutSizeType { Absolute, Percent }
-    public enum eTextAlignment { Default, Left, Center, Right }
 }
 
 namespace DevComponents.Editors
 {
     public enum eTriggerType { Immediate, ValueCommit }
-    public enum eInputButtonDisplay { Always, OnFocus, Never }
 }
 
 namespace DevComponents.AdvTree
 {
     public enum eExpandButtonType { Ellipse, Rectangle, Triangle, Image }
-    public enum eView { Tree, Tile }
-    public enum eCellEditorType { Default, Custom }
 }
 
 namespace DevComponents.Tree
@@ -56,7 +44,5 @@ namespace DevComponents.Tree
     public enum eStyleBorderType { None, Solid, Dash, Dot, DashDot, DashDotDot, Double, Etched }
     public enum eColorSchemePart { None, BarBackground, BarBackground2, BarDockedBorder, ItemText, ItemHotBackground, ItemHotBackground2, PanelBackground, PanelBackground2, PanelBorder }
     public enum eExpandButtonType { Ellipse, Rectangle, Image }
-    public enum eNodeLayout { Map, Diagram }
-    public enum eNodeConnectorType { Line, Curve }
     public enum eStyleTextAlignment { Near, Center, Far }
 }

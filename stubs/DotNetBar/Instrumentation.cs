@@ -9,7 +9,6 @@ using System.Windows.Forms;
 namespace DevComponents.Instrumentation
 {
     public enum Orientation { Horizontal, Vertical }
-    public enum GaugeFrameStyle { None, Circular, Rectangular, RoundedRectangular }
 
     public class GradientFillColor
     {
@@ -60,7 +59,6 @@ namespace DevComponents.Instrumentation
 
     public class StateIndicator : GaugeText
     {
-        public PointF Location2 { get; set; }
         public float Angle { get; set; }
     }
 
@@ -80,7 +78,7 @@ namespace DevComponents.Instrumentation
         public double Value
         {
             get { return value; }
-            set { double v = Scale == null ? value : Math.Max(Scale.MinValue, Math.Min(Scale.MaxValue, value)); if (v == this.value) return; this.value = v; Gauge?.RaisePointerChanged(this); Gauge?.Invalidate(); }
+            set { double v = Scale == null ? value : Math.Max(Scale.MinValue, Math.Min(Scale.MaxValue, value)); if (v == this.value) return; this.value = v; Gauge?.Invalidate(); }
         }
         public double SnapInterval { get; set; }
         public bool AllowUserChange { get; set; }
@@ -154,17 +152,6 @@ namespace DevComponents.Instrumentation
     public class GaugeFrame
     {
         public GradientFillColor BackColor { get; set; } = new GradientFillColor(Color.WhiteSmoke);
-        public GradientFillColor FrameColor { get; set; } = new GradientFillColor(Color.Gray);
-        public GaugeFrameStyle Style { get; set; } = GaugeFrameStyle.Rectangular;
-        public float InnerBevel { get; set; }
-        public float OuterBevel { get; set; }
-        public float RoundRectangleArc { get; set; }
-    }
-
-    public class PointerChangedEventArgs : EventArgs
-    {
-        public PointerChangedEventArgs(GaugePointer pointer) { Pointer = pointer; }
-        public GaugePointer Pointer { get; }
     }
 
     /// <summary>A gauge: circular scales as dials with needles, linear scales as bars with markers.</summary>
@@ -184,9 +171,6 @@ namespace DevComponents.Instrumentation
         public bool AntiAlias { get; set; }
         public void BeginInit() { }
         public void EndInit() { Invalidate(); }
-        public event EventHandler<PointerChangedEventArgs> PointerChanged;
-        public event EventHandler<PointerChangedEventArgs> PointerValueChanged;
-        internal void RaisePointerChanged(GaugePointer p) { var e = new PointerChangedEventArgs(p); PointerChanged?.Invoke(this, e); PointerValueChanged?.Invoke(this, e); }
 
         Rectangle BarBounds(GaugeLinearScale s)
         {

@@ -84,7 +84,6 @@ namespace DevComponents.DotNetBar
         public bool BeginGroup { get; set; }
         public bool GlobalItem { get; set; }
         public bool Stretch { get; set; }
-        public bool ThemeAware { get; set; }
         public bool CanCustomize { get; set; } = true;
         public bool Displayed { get { return ToolItem != null && ToolItem.Visible; } }
         public virtual bool Expanded { get; set; }
@@ -92,7 +91,6 @@ namespace DevComponents.DotNetBar
         public eDotNetBarStyle Style { get; set; }
         public string Category { get; set; }
         public string Description { get; set; }
-        public string GlobalName { get; set; }
         public string AccessibleName { get; set; }
         public AccessibleRole AccessibleRole { get; set; }
         public Control ContainerControl { get { return ToolItem == null ? null : ToolItem.Owner; } }
@@ -103,7 +101,6 @@ namespace DevComponents.DotNetBar
         protected virtual void OnClick(EventArgs e) { Click?.Invoke(this, e); }
         public void RaiseClick() { OnClick(EventArgs.Empty); }
         public virtual void Refresh() { ToolItem?.Invalidate(); }
-        public void RecalcSize() { }
         public virtual BaseItem Copy() { return (BaseItem)MemberwiseClone(); }
         public override string ToString() { return Text ?? Name ?? base.ToString(); }
         protected override void Dispose(bool disposing) { if (disposing) ToolItem?.Dispose(); base.Dispose(disposing); }
@@ -121,18 +118,11 @@ namespace DevComponents.DotNetBar
         public bool AutoCheckOnClick { get; set; }
         public string OptionGroup { get; set; }
         public eButtonStyle ButtonStyle { get; set; }
-        public eImagePosition ImagePosition { get; set; }
         public List<eShortcut> Shortcuts { get; } = new List<eShortcut>();
         public Size ImageFixedSize { get; set; }
         public int SubItemsExpandWidth { get; set; }
-        public bool AutoExpandOnClick { get; set; }
-        public bool SplitButton { get; set; }
-        public bool FixedSize { get; set; }
-        public int HotTrackingStyle { get; set; }
         public string Symbol { get; set; }
         public float SymbolSize { get; set; }
-        public Color SymbolColor { get; set; }
-        public string KeyTips { get; set; }
         public Control PopupContainerControl { get; set; }
         public object CommandParameter { get; set; }
         public Command Command
@@ -141,15 +131,8 @@ namespace DevComponents.DotNetBar
             set { command = value; if (value != null) { if (!string.IsNullOrEmpty(value.Text) && string.IsNullOrEmpty(Text)) Text = value.Text; value.Attach(this); } }
         }
         public bool Selected { get { return Menu.Selected; } }
-        public Image HoverImage { get; set; }
-        public Image DisabledImage { get; set; }
-        public Image PressedImage { get; set; }
-        public Image ImageSmall { get; set; }
         public Color ForeColor { get { return Menu.ForeColor; } set { Menu.ForeColor = value; } }
         public eButtonColor ColorTable { get; set; }
-        public int ImagePaddingHorizontal { get; set; }
-        public int ImagePaddingVertical { get; set; }
-        public bool ShowSubItems { get; set; } = true;
         public void PerformClick() { RaiseClick(); }
         public void Expand() { Menu.ShowDropDown(); }
         protected override void OnClick(EventArgs e)
@@ -166,27 +149,15 @@ namespace DevComponents.DotNetBar
         }
     }
 
-    /// <summary>A check box item.</summary>
-    public class CheckBoxItem : ButtonItem
-    {
-        public CheckBoxItem() { AutoCheckOnClick = true; }
-        public CheckBoxItem(string name, string text) : base(name, text) { AutoCheckOnClick = true; }
-        public event EventHandler CheckedChanged { add { ((ToolStripMenuItem)ToolItem).CheckedChanged += value; } remove { ((ToolStripMenuItem)ToolItem).CheckedChanged -= value; } }
-    }
 
     /// <summary>Colour-picking button: its click opens a ColorDialog.</summary>
     public class ColorPickerDropDown : ButtonItem
     {
         public Color SelectedColor { get; set; }
-        public bool DisplayThemeColors { get; set; }
-        public bool DisplayStandardColors { get; set; }
-        public bool DisplayMoreColors { get; set; }
-        public Rectangle SelectedColorImageRectangle { get; set; }
-        public event EventHandler SelectedColorChanged;
         protected override void OnClick(EventArgs e)
         {
             using (var dlg = new ColorDialog { Color = SelectedColor })
-                if (dlg.ShowDialog() == DialogResult.OK) { SelectedColor = dlg.Color; SelectedColorChanged?.Invoke(this, EventArgs.Empty); }
+                if (dlg.ShowDialog() == DialogResult.OK) { SelectedColor = dlg.Color; }
             base.OnClick(e);
         }
     }
@@ -224,16 +195,13 @@ namespace DevComponents.DotNetBar
         public int Height { get { return ToolItem.Height; } set { } }
         public StringAlignment TextAlignment { get; set; }
         public StringAlignment TextLineAlignment { get; set; }
-        public eBorderType BorderType { get; set; }
         public eBorderSide BorderSide { get; set; }
         public Color BorderColor { get; set; }
         public bool WordWrap { get; set; }
-        public bool SingleLineColor { get; set; }
         public int PaddingLeft { get; set; }
         public int PaddingRight { get; set; }
         public int PaddingTop { get; set; }
         public int PaddingBottom { get; set; }
-        public eImagePosition ImagePosition { get; set; }
     }
 
     public class TextBoxItem : BaseItem
@@ -245,12 +213,8 @@ namespace DevComponents.DotNetBar
         ToolStripTextBox Box { get { return (ToolStripTextBox)ToolItem; } }
         public TextBox TextBox { get { return Box.TextBox; } }
         public int TextBoxWidth { get { return Box.Width; } set { Box.AutoSize = false; Box.Width = value; } }
-        public int TextBoxHeight { get; set; }
-        public string WatermarkText { get; set; }
         public Color WatermarkColor { get; set; }
-        public Font WatermarkFont { get; set; }
         public string Caption { get; set; }
-        public bool SelectAllOnFocus { get; set; }
         public int MaxLength { get { return Box.MaxLength; } set { Box.MaxLength = value; } }
         public event EventHandler TextChanged;
         public event KeyEventHandler KeyDown;
@@ -259,7 +223,7 @@ namespace DevComponents.DotNetBar
 
     public class ComboBoxItem : BaseItem
     {
-        public ComboBoxItem() : base() { Combo.SelectedIndexChanged += (s, e) => SelectedIndexChanged?.Invoke(this, e); Combo.TextChanged += (s, e) => ComboBoxTextChanged?.Invoke(this, e); }
+        public ComboBoxItem() : base() { Combo.SelectedIndexChanged += (s, e) => SelectedIndexChanged?.Invoke(this, e); }
         public ComboBoxItem(string name) : this() { Name = name; }
         public ComboBoxItem(string name, string text) : this() { Name = name; Text = text; }
         internal override ToolStripItem CreateToolItem() { return new ToolStripComboBox(); }
@@ -274,25 +238,9 @@ namespace DevComponents.DotNetBar
         public int DropDownWidth { get { return Combo.DropDownWidth; } set { Combo.DropDownWidth = value; } }
         public int ItemHeight { get; set; }
         public string Caption { get; set; }
-        public bool FontCombo { get; set; }
         public event EventHandler SelectedIndexChanged;
-        public event EventHandler ComboBoxTextChanged;
     }
 
-    /// <summary>Hosts a Windows Forms control among the items.</summary>
-    public class ControlContainerItem : BaseItem
-    {
-        public ControlContainerItem() : base() { }
-        public ControlContainerItem(string name) : base(name) { }
-        internal override ToolStripItem CreateToolItem() { return new ToolStripControlHost(new Panel()); }
-        public Control Control
-        {
-            get { var c = ((ToolStripControlHost)ToolItem).Control; return c is Panel && c.Controls.Count == 1 ? c.Controls[0] : c; }
-            set { var p = ((ToolStripControlHost)ToolItem).Control; p.Controls.Clear(); if (value != null) { p.Size = value.Size; value.Dock = DockStyle.Fill; p.Controls.Add(value); } }
-        }
-        public bool AllowItemResize { get; set; }
-        public int MenuVisibility { get; set; }
-    }
 
     /// <summary>Spinning progress shown as a marquee progress bar.</summary>
     public class CircularProgressItem : BaseItem
@@ -310,11 +258,7 @@ namespace DevComponents.DotNetBar
         public int Value { get; set; }
         public int Maximum { get; set; } = 100;
         public int Minimum { get; set; }
-        public bool ProgressTextVisible { get; set; }
-        public string ProgressText { get; set; }
-        public Size ProgressBarSize { get; set; }
         public Color PieBorderDark { get; set; }
-        public Color PieBorderLight { get; set; }
         public void Start() { IsRunning = true; }
         public void Stop() { IsRunning = false; }
     }
@@ -328,12 +272,9 @@ namespace DevComponents.DotNetBar
         public ElementStyle BackgroundStyle { get; } = new ElementStyle();
         public ElementStyle TitleStyle { get; } = new ElementStyle();
         public ElementStyle TitleMouseOverStyle { get; } = new ElementStyle();
-        public eItemAlignment HorizontalItemAlignment { get; set; }
-        public eItemAlignment VerticalItemAlignment { get; set; }
         public bool MultiLine { get; set; }
         public int ItemSpacing { get; set; }
         public Size MinimumSize { get; set; }
-        public bool ResizeItemsToFit { get; set; }
         public string TitleText { get; set; }
     }
 
@@ -341,10 +282,6 @@ namespace DevComponents.DotNetBar
     {
         public Size DefaultSize { get; set; }
         public bool StretchGallery { get; set; }
-        public bool EnableGalleryPopup { get; set; }
-        public bool ScrollResizeBy { get; set; }
-        public bool IncrementalSizing { get; set; }
-        public Size PopupGallerySize { get; set; }
     }
 
     public class LocalizeEventArgs : EventArgs
@@ -400,35 +337,24 @@ namespace DevComponents.DotNetBar
             foreach (var c in Colors)
             {
                 var b = new Button { BackColor = c, Size = new Size(18, 18), FlatStyle = FlatStyle.Flat, Margin = new Padding(1) };
-                b.Click += (s, e) => { SelectedColor = c; SelectedColorChanged?.Invoke(this, EventArgs.Empty); };
+                b.Click += (s, e) => SelectedColor = c;
                 flow.Controls.Add(b);
             }
             Controls.Add(flow);
             Size = new Size(80, 80);
         }
         public Color SelectedColor { get; set; }
-        public event EventHandler SelectedColorChanged;
     }
 
     public class RadialMenuItem : ButtonItem
     {
         public bool TextVisible { get; set; } = true;
-        public Size CircularMenuDiameter { get; set; }
     }
 
     /// <summary>Radial menu colours: plain settings.</summary>
     public class RadialMenuColorTable
     {
         public Color RadialMenuItemDisabledForeground { get; set; }
-        public Color RadialMenuItemForeground { get; set; }
-        public Color RadialMenuItemMouseOverForeground { get; set; }
-        public Color RadialMenuBackground { get; set; }
-        public Color RadialMenuBorder { get; set; }
-        public Color RadialMenuButtonBackground { get; set; }
-        public Color RadialMenuButtonBorder { get; set; }
-        public Color RadialMenuExpandForeground { get; set; }
-        public Color RadialMenuInactiveBorder { get; set; }
-        public Color RadialMenuItemMouseOverBackground { get; set; }
     }
 
     /// <summary>Its sub items pop up as a context menu at MenuLocation while Expanded; Closed follows.</summary>
@@ -469,7 +395,6 @@ namespace DevComponents.DotNetBar
         public int Diameter { get { return container.Diameter; } set { container.Diameter = value; } }
         public Image Image { get; set; }
         public bool IsOpen { get { return container.Expanded; } set { if (value) container.MenuLocation = PointToScreen(new Point(0, Height)); container.Expanded = value; } }
-        public event EventHandler MenuClosed { add { container.Closed += value; } remove { container.Closed -= value; } }
         protected override void OnClick(EventArgs e) { base.OnClick(e); IsOpen = true; }
         protected override void OnPaint(PaintEventArgs e)
         {

@@ -24,15 +24,12 @@ namespace DevComponents.DotNetBar.Layout
         public int Width { get; set; } = 100;
         public int Height { get; set; } = 28;
         public eLayoutSizeType WidthType { get; set; } = eLayoutSizeType.Absolute;
-        public eLayoutSizeType HeightType { get; set; } = eLayoutSizeType.Absolute;
         public Size MinSize { get; set; }
         public Padding Padding { get; set; } = new Padding(4);
         public Padding TextPadding { get; set; }
         public bool Visible { get; set; } = true;
         public bool TextVisible { get; set; } = true;
-        public eTextAlignment TextAlignment { get; set; }
         public int TextSize { get; set; }
-        public eLayoutSizeType TextSizeType { get; set; }
         public Color TextColor { get; set; }
         public object Tag { get; set; }
         internal Rectangle TextBounds;
@@ -42,7 +39,6 @@ namespace DevComponents.DotNetBar.Layout
     {
         public Control Control { get; set; }
     }
-    public class LayoutSpacerItem : LayoutItemBase { }
 
     public class LayoutGroup : LayoutItemBase
     {

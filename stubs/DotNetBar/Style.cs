@@ -51,7 +51,6 @@ namespace DevComponents.DotNetBar
         public bool WordWrap { get; set; }
         public Font Font { get; set; }
         public Image BackgroundImage { get; set; }
-        public eBackgroundImagePosition BackgroundImagePosition { get; set; }
         public eStyleBorderType BorderTop { get; set; }
         public eStyleBorderType BorderBottom { get; set; }
         public eStyleBorderType BorderLeft { get; set; }
@@ -91,10 +90,6 @@ namespace DevComponents.DotNetBar
         public int BorderBottomWidth { get; set; }
         public int BorderLeftWidth { get; set; }
         public int BorderRightWidth { get; set; }
-        public Color BorderTopColor { get; set; }
-        public Color BorderBottomColor { get; set; }
-        public Color BorderLeftColor { get; set; }
-        public Color BorderRightColor { get; set; }
         public eStyleTextAlignment TextAlignment { get; set; }
         public eStyleTextAlignment TextLineAlignment { get; set; }
         public bool WordWrap { get; set; }
@@ -108,7 +103,6 @@ namespace DevComponents.DotNetBar
         public int MarginTop { get; set; }
         public int MarginBottom { get; set; }
         public Image BackgroundImage { get; set; }
-        public eBackgroundImagePosition BackgroundImagePosition { get; set; }
         public Color ForeColor { get { return TextColor; } set { TextColor = value; } }
     }
 
@@ -123,11 +117,9 @@ namespace DevComponents.DotNetBar
         public Color BarDockedBorder { get; set; }
         public Color ItemText { get; set; }
         public Color ItemExpandedBackground { get; set; }
-        public Color ItemHotBackground { get; set; }
         public Color ItemHotBackground2 { get; set; }
         public Color ItemPressedBackground { get; set; }
         public Color ItemPressedBackground2 { get; set; }
-        public Color MenuBackground { get; set; }
         public Color MenuSide { get; set; }
         public Color MenuUnusedSide { get; set; }
         public Color PanelBackground { get; set; }
@@ -144,12 +136,9 @@ namespace DevComponents.DotNetBar
         public StyleManager() { }
         public StyleManager(IContainer container) { container?.Add(this); }
         public eStyle ManagerStyle { get; set; }
-        public Color ManagerColorTint { get; set; }
         public Metro.ColorTables.MetroColorGeneratorParameters MetroColorParameters { get; set; }
         public bool Enabled { get; set; } = true;
         public static eStyle Style { get; set; }
-        public static Color ColorTint { get; set; }
-        public static void ChangeStyle(eStyle style, Color tint) { Style = style; ColorTint = tint; }
     }
 
     /// <summary>Text of a rich tooltip.</summary>
@@ -157,24 +146,18 @@ namespace DevComponents.DotNetBar
     {
         public SuperTooltipInfo() { }
         public SuperTooltipInfo(string headerText, string footerText, string bodyText, Image bodyImage, Image footerImage, eTooltipColor color)
-        { HeaderText = headerText; FooterText = footerText; BodyText = bodyText; BodyImage = bodyImage; FooterImage = footerImage; Color = color; }
-        public SuperTooltipInfo(string headerText, string footerText, string bodyText, Image bodyImage, Image footerImage, eTooltipColor color, bool headerVisible, bool footerVisible, Size customSize)
-            : this(headerText, footerText, bodyText, bodyImage, footerImage, color) { HeaderVisible = headerVisible; FooterVisible = footerVisible; CustomSize = customSize; }
+        { HeaderText = headerText; FooterText = footerText; BodyText = bodyText; Color = color; }
         public string HeaderText { get; set; }
         public string FooterText { get; set; }
         public string BodyText { get; set; }
-        public Image BodyImage { get; set; }
-        public Image FooterImage { get; set; }
         public eTooltipColor Color { get; set; }
-        public bool HeaderVisible { get; set; } = true;
-        public bool FooterVisible { get; set; } = true;
         public Size CustomSize { get; set; }
         internal string Plain()
         {
             var parts = new List<string>();
-            if (HeaderVisible && !string.IsNullOrEmpty(HeaderText)) parts.Add(HeaderText);
+            if (!string.IsNullOrEmpty(HeaderText)) parts.Add(HeaderText);
             if (!string.IsNullOrEmpty(BodyText)) parts.Add(BodyText);
-            if (FooterVisible && !string.IsNullOrEmpty(FooterText)) parts.Add(FooterText);
+            if (!string.IsNullOrEmpty(FooterText)) parts.Add(FooterText);
             return System.Text.RegularExpressions.Regex.Replace(string.Join(Environment.NewLine, parts), "<br\\s*/?>", Environment.NewLine).Replace("<b>", "").Replace("</b>", "");
         }
     }
@@ -189,13 +172,7 @@ namespace DevComponents.DotNetBar
         public bool Enabled { get { return tip.Active; } set { tip.Active = value; } }
         public SuperTooltipInfo DefaultTooltipSettings { get; set; }
         public eTooltipColor DefaultFont { get; set; }
-        public bool CheckTooltipPosition { get; set; }
-        public int DelayTooltipHideDuration { get; set; }
-        public bool HoverDelayMultiplier { get; set; }
-        public bool IgnoreFormActiveState { get; set; }
-        public int MinimumTooltipSize { get; set; }
         public bool PositionBelowControl { get; set; }
-        public bool ShowTooltipImmediately { get; set; }
         public string LicenseKey { get; set; }
         public bool CanExtend(object extendee) { return extendee is Control || extendee is BaseItem; }
         public SuperTooltipInfo GetSuperTooltip(object item) { SuperTooltipInfo i; infos.TryGetValue(item, out i); return i; }
@@ -207,8 +184,6 @@ namespace DevComponents.DotNetBar
             var b = item as BaseItem;
             if (b != null) b.Tooltip = info == null ? null : info.Plain();
         }
-        public void HideTooltip() { }
-        public void ShowTooltip(object item) { }
         protected override void Dispose(bool disposing) { if (disposing) tip.Dispose(); base.Dispose(disposing); }
     }
 
@@ -221,7 +196,6 @@ namespace DevComponents.DotNetBar
         public string Text { get; set; }
         public Image Image { get; set; }
         public bool Checked { get; set; }
-        public int DisplayPosition { get; set; }
         public string Tooltip { get; set; }
     }
 }

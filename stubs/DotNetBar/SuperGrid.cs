@@ -19,7 +19,6 @@ namespace DevComponents.DotNetBar.SuperGrid
     public enum RelativeSelection { None, FirstVisibleCell, FirstVisibleRow, LastVisibleCell, LastVisibleRow, Cell, Row }
     public enum SelectionGranularity { Cell, Row, RowWithCellHighlight }
     public enum KeyboardEditMode { None, EditOnEntry, EditOnKeystroke, EditOnKeystrokeOrF2, EditOnF2 }
-    public enum MouseEditMode { None, SingleClick, DoubleClick }
     public enum ImageVisibility { NotSet, Auto, Always, Never, True, False }
     public enum CellMergeMode { None, Horizontal, Vertical, Column, Row }
 
@@ -72,7 +71,6 @@ namespace DevComponents.DotNetBar.SuperGrid
                 expanded = value; Touch();
             }
         }
-        public bool ShowTreeButton { get; set; } = true;
         public void ExpandAll() { foreach (var r in Rows.OfType<GridContainer>()) { r.Expanded = true; r.ExpandAll(); } }
         public void CollapseAll() { foreach (var r in Rows.OfType<GridContainer>()) { r.Expanded = false; r.CollapseAll(); } }
     }
@@ -83,13 +81,9 @@ namespace DevComponents.DotNetBar.SuperGrid
         public int RowHeight { get; set; }
         public bool ShowFilterToolTips { get; set; }
         public ImageVisibility FilterImageVisibility { get; set; }
-        public bool AllowSelection { get; set; }
-        public bool ShowHeaderImages { get; set; }
-        public bool AutoApplyMergeCellStyles { get; set; }
     }
     public class GridHeader { public string Text { get; set; } public bool Visible { get; set; } public int RowHeight { get; set; } }
     public class GridFilter { public bool Visible { get; set; } public bool ShowToolTips { get; set; } public bool ShowPanelFilterExpr { get; set; } public int RowHeight { get; set; } }
-    public class GridFooter { public string Text { get; set; } public bool Visible { get; set; } }
 
     public class GridColumnCollection : CustomCollection<GridColumn>
     {
@@ -116,9 +110,7 @@ namespace DevComponents.DotNetBar.SuperGrid
         public GridColumnHeader ColumnHeader { get; } = new GridColumnHeader();
         public GridHeader Header { get; } = new GridHeader();
         public GridFilter Filter { get; } = new GridFilter();
-        public GridFooter Footer { get; } = new GridFooter();
         public CellVisualStyles CellStyles { get; } = new CellVisualStyles();
-        public GridPanelVisualStyle DefaultVisualStyles { get; } = new GridPanelVisualStyle();
         public bool ReadOnly { get { return readOnly; } set { readOnly = value; Owner?.ApplySettings(); } }
         public bool AllowEdit { get { return allowEdit; } set { allowEdit = value; Owner?.ApplySettings(); } }
         public bool MultiSelect { get; set; } = true;
@@ -126,8 +118,6 @@ namespace DevComponents.DotNetBar.SuperGrid
         public bool ShowColumnHeader { get { return ColumnHeader.Visible; } set { ColumnHeader.Visible = value; } }
         public bool ShowTreeLines { get; set; }
         public bool ShowTreeButtons { get; set; }
-        public bool ShowRowGridIndex { get; set; }
-        public bool ShowInsertRow { get; set; }
         public bool AllowRowHeaderResize { get; set; }
         public bool AllowRowResize { get; set; }
         public bool AllowNullCellMerge { get; set; }
@@ -141,22 +131,15 @@ namespace DevComponents.DotNetBar.SuperGrid
         public bool EnterKeySelectsNextRow { get; set; }
         public bool UseAlternateColumnStyle { get; set; }
         public bool UseAlternateRowStyle { get; set; }
-        public bool ShowCellInfo { get; set; }
-        public bool FocusCuesEnabled { get; set; }
         public int DefaultRowHeight { get; set; }
-        public int FrozenColumnCount { get; set; }
-        public int FrozenRowCount { get; set; }
         public CellMergeMode CellMergeMode { get; set; }
         public ColumnAutoSizeMode ColumnAutoSizeMode { get; set; }
         public RelativeSelection InitialSelection { get; set; }
-        public RelativeSelection InitialActiveRow { get; set; }
         public KeyboardEditMode KeyboardEditMode { get; set; }
-        public MouseEditMode MouseEditMode { get; set; }
         public RowDragBehavior RowDragBehavior { get; set; }
         public RowDoubleClickBehavior RowDoubleClickBehavior { get; set; }
         public SelectionGranularity SelectionGranularity { get; set; }
         public object DataSource { get; set; }
-        public string DataMember { get; set; }
 
         /// <summary>A new row with one empty cell per column, not yet added.</summary>
         public GridRow NewRow() { var r = new GridRow { PendingPanel = this }; foreach (var c in Columns) r.Cells.Add(new GridCell(c.DefaultNewRowCellValue)); return r; }
@@ -167,20 +150,14 @@ namespace DevComponents.DotNetBar.SuperGrid
         public SelectedElementCollection GetSelectedRows() { var s = new SelectedElementCollection(); if (Owner != null) foreach (var r in Owner.SelectedGridRows()) s.Add(r); return s; }
         public SelectedElementCollection GetSelectedCells() { var s = new SelectedElementCollection(); if (Owner != null) foreach (var c in Owner.SelectedGridCells()) s.Add(c); return s; }
         public void SetSelectedRows(int startIndex, int count, bool selected) { Owner?.SelectRows(startIndex, count, selected); }
-        public void SetSelected(GridElement item, bool selected) { var r = item as GridRow; if (r != null) Owner?.SelectRow(r, selected); }
         public void ClearSelectedRows() { Owner?.ClearSelection(); }
         public void ClearSelectedCells() { Owner?.ClearSelection(); }
         public void ClearAll() { Rows.Clear(); Columns.Clear(); }
-        public void PurgeDeletedRows() { }
-        public void InvalidateRender() { Touch(); }
-        public void SetActiveRow(GridRow row) { row?.SetActive(); }
-        public GridCell GetCell(int rowIndex, int columnIndex) { var r = rowIndex >= 0 && rowIndex < Rows.Count ? Rows[rowIndex] as GridRow : null; return r == null || columnIndex < 0 || columnIndex >= r.Cells.Count ? null : r.Cells[columnIndex]; }
         public void Sort() { }
     }
 
     public class SelectedElementCollection : List<GridElement>
     {
-        public GridElement[] ToArray2() { return ToArray(); }
     }
 
     public class GridCellCollection : CustomCollection<GridCell>
@@ -218,19 +195,15 @@ namespace DevComponents.DotNetBar.SuperGrid
         public bool ReadOnly { get; set; }
         public bool Checked { get; set; }
         public bool IsDeleted { get; set; }
-        public object DataItem { get; set; }
-        public string RowHeaderText { get; set; }
         public int Index { get { var p = Parent as GridContainer; return p == null ? -1 : p.Rows.IndexOf(this); } }
         public int RowIndex { get { return Index; } }
         public int GridIndex { get { return ViewRow == null ? -1 : ViewRow.Index; } }
         public bool IsSelected { get { return ViewRow != null && ViewRow.Selected; } set { SuperGrid?.SelectRow(this, value); } }
         public bool IsActive { get { return GridPanel != null && GridPanel.ActiveRow == this; } }
-        public GridCell GetCell(int index) { return index >= 0 && index < Cells.Count ? Cells[index] : null; }
         public void EnsureVisible() { SuperGrid?.ShowRow(this); }
         public void EnsureVisible(bool center) { EnsureVisible(); }
         public bool SetActive() { SuperGrid?.Activate(this, -1); return true; }
         public void SetActive(bool select) { SetActive(); }
-        public void InvalidateRender() { Touch(); }
     }
 
     public class GridCell : GridElement
@@ -251,7 +224,6 @@ namespace DevComponents.DotNetBar.SuperGrid
         public GridColumn GridColumn { get { var p = GridPanel; int i = ColumnIndex; return p == null || i < 0 || i >= p.Columns.Count ? null : p.Columns[i]; } }
         public bool ReadOnly { get { return readOnly; } set { readOnly = value; Refresh(); } }
         public bool AllowEdit { get; set; } = true;
-        public bool AllowSelection { get; set; } = true;
         public bool Merged { get; set; }
         public bool IsSelected { get { var v = View; return v != null && v.Selected; } set { var v = View; if (v != null) v.Selected = value; } }
         public bool IsActive { get { return GridPanel != null && GridPanel.ActiveCell == this; } }
@@ -261,7 +233,6 @@ namespace DevComponents.DotNetBar.SuperGrid
         public string ToolTip { get; set; }
         public bool SetActive() { var r = GridRow; SuperGrid?.Activate(r, ColumnIndex); return true; }
         public void EnsureVisible() { GridRow?.EnsureVisible(); }
-        public void InvalidateRender() { Refresh(); }
         internal DataGridViewCell View { get { var r = GridRow; int i = ColumnIndex; return r == null || r.ViewRow == null || r.ViewRow.DataGridView == null || i < 0 || i >= r.ViewRow.Cells.Count ? null : r.ViewRow.Cells[i]; } }
         void Refresh() { SuperGrid?.ShowValue(this); }
         public override string ToString() { return FormattedValue; }
@@ -282,8 +253,6 @@ namespace DevComponents.DotNetBar.SuperGrid
         public bool ReadOnly { get { return readOnly; } set { readOnly = value; Owner?.MarkColumnsDirty(); } }
         public bool AllowEdit { get { return allowEdit; } set { allowEdit = value; Owner?.MarkColumnsDirty(); } }
         public Type EditorType { get { return editorType; } set { editorType = value; Owner?.MarkColumnsDirty(); } }
-        public Type RenderType { get; set; }
-        public object EditorParams { get; set; }
         public int MinimumWidth { get; set; }
         public int FillWeight { get; set; } = 100;
         public ColumnAutoSizeMode AutoSizeMode { get; set; }
@@ -294,8 +263,6 @@ namespace DevComponents.DotNetBar.SuperGrid
         public string DataPropertyName { get; set; }
         public object DefaultNewRowCellValue { get; set; }
         public int DisplayIndex { get; set; }
-        public bool AllowSelection { get; set; } = true;
-        public bool ResizeMode { get; set; }
         public CellVisualStyles CellStyles { get; } = new CellVisualStyles();
         public ColumnHeaderVisualStyles HeaderStyles { get; } = new ColumnHeaderVisualStyles();
         public int ColumnIndex { get { var p = Parent as GridPanel; return p == null ? -1 : p.Columns.IndexOf(this); } }
@@ -354,12 +321,6 @@ namespace DevComponents.DotNetBar.SuperGrid
         public GridCell OldActiveCell { get; }
         public GridCell NewActiveCell { get; }
     }
-    public class GridRowActivatedEventArgs : GridEventArgs
-    {
-        public GridRowActivatedEventArgs(GridPanel gridPanel, GridRow oldRow, GridRow newRow) : base(gridPanel) { OldActiveRow = oldRow; NewActiveRow = newRow; }
-        public GridRow OldActiveRow { get; }
-        public GridRow NewActiveRow { get; }
-    }
     public class GridBeforeExpandEventArgs : GridCancelEventArgs
     {
         public GridBeforeExpandEventArgs(GridPanel gridPanel, GridContainer container) : base(gridPanel) { GridContainer = container; }
@@ -405,10 +366,9 @@ namespace DevComponents.DotNetBar.SuperGrid
                 if (cell == lastActive) return;
                 var old = lastActive; lastActive = cell;
                 CellActivated?.Invoke(this, new GridCellActivatedEventArgs(primary, old, cell));
-                if (old?.GridRow != cell?.GridRow) RowActivated?.Invoke(this, new GridRowActivatedEventArgs(primary, old?.GridRow, cell?.GridRow));
             };
             view.SelectionChanged += (s, e) => { if (!syncing) SelectionChanged?.Invoke(this, new GridEventArgs(primary)); };
-            view.CellClick += (s, e) => { var c = CellAt(e.RowIndex, e.ColumnIndex); if (c != null) { CellClick?.Invoke(this, new GridCellClickEventArgs(primary, c, new MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))); RunEditor(c); } };
+            view.CellClick += (s, e) => { var c = CellAt(e.RowIndex, e.ColumnIndex); if (c != null) RunEditor(c); };
             view.CellDoubleClick += (s, e) =>
             {
                 var c = CellAt(e.RowIndex, e.ColumnIndex);
@@ -437,19 +397,13 @@ namespace DevComponents.DotNetBar.SuperGrid
         public TabSelection TabSelection { get; set; }
         public FilterColorTable FilterExprColors { get; } = new FilterColorTable();
         public bool ShowCustomFilterHelp { get; set; }
-        public DefaultVisualStyles DefaultVisualStyles { get; } = new DefaultVisualStyles();
-        public bool SizingStyle { get; set; }
         public void BeginInit() { }
         public void EndInit() { MarkColumnsDirty(); }
         public void BeginUpdate() { }
         public void EndUpdate() { Sync(); }
         public new void Refresh() { Sync(); base.Refresh(); }
-        public GridCell GetCellAt(Point pt) { var h = view.HitTest(pt.X, pt.Y); return CellAt(h.RowIndex, h.ColumnIndex); }
-        public GridElement GetElementAt(Point pt) { var h = view.HitTest(pt.X, pt.Y); return (GridElement)CellAt(h.RowIndex, h.ColumnIndex) ?? RowAt(h.RowIndex); }
 
         public event EventHandler<GridCellActivatedEventArgs> CellActivated;
-        public event EventHandler<GridRowActivatedEventArgs> RowActivated;
-        public event EventHandler<GridCellClickEventArgs> CellClick;
         public event EventHandler<GridCellDoubleClickEventArgs> CellDoubleClick;
         public event EventHandler<GridCellValidatedEventArgs> CellValidated;
         public event EventHandler<GridCellValueChangedEventArgs> CellValueChanged;
@@ -646,11 +600,6 @@ namespace DevComponents.DotNetBar.SuperGrid
         public GridCell EditorCell { get; private set; }
         public virtual void InitializeContext(GridCell cell, CellVisualStyle style) { EditorCell = cell; }
     }
-    public class GridTextBoxXEditControl : DevComponents.DotNetBar.Controls.TextBoxX
-    {
-        public GridCell EditorCell { get; private set; }
-        public virtual void InitializeContext(GridCell cell, CellVisualStyle style) { EditorCell = cell; }
-    }
 
     public class FilterColorTable
     {
@@ -698,9 +647,7 @@ namespace DevComponents.DotNetBar.SuperGrid.Style
         public Alignment Alignment { get; set; }
         public Tbool AllowWrap { get; set; }
         public Tbool AllowMultiLine { get; set; }
-        public Tbool ImageOverlay { get; set; }
         public Image Image { get; set; }
-        public Alignment ImageAlignment { get; set; }
     }
     public class ColumnHeaderVisualStyle : CellVisualStyle { }
 
@@ -709,7 +656,6 @@ namespace DevComponents.DotNetBar.SuperGrid.Style
         internal Action Changed { set { Default.Changed = value; } }
         public CellVisualStyle Default { get; } = new CellVisualStyle();
         public CellVisualStyle Selected { get; } = new CellVisualStyle();
-        public CellVisualStyle MouseOver { get; } = new CellVisualStyle();
         public CellVisualStyle ReadOnly { get; } = new CellVisualStyle();
         public CellVisualStyle Empty { get; } = new CellVisualStyle();
     }
@@ -717,13 +663,5 @@ namespace DevComponents.DotNetBar.SuperGrid.Style
     {
         public ColumnHeaderVisualStyle Default { get; } = new ColumnHeaderVisualStyle();
         public ColumnHeaderVisualStyle Selected { get; } = new ColumnHeaderVisualStyle();
-        public ColumnHeaderVisualStyle MouseOver { get; } = new ColumnHeaderVisualStyle();
     }
-    public class GridPanelVisualStyle
-    {
-        public CellVisualStyles CellStyles { get; } = new CellVisualStyles();
-        public ColumnHeaderVisualStyles ColumnHeaderStyles { get; } = new ColumnHeaderVisualStyles();
-        public CellVisualStyle AlternateRowCellStyles { get; } = new CellVisualStyle();
-    }
-    public class DefaultVisualStyles : GridPanelVisualStyle { }
 }
