@@ -44,6 +44,15 @@ Public Module MathModule
         Return If(value, 1, 0)
     End Function
 
+    ''' <summary>
+    ''' value brought into first..last by wrapping round: with 8 and 14, 15 gives 8 again, so a
+    ''' running count cycles through the range.
+    ''' </summary>
+    Public Function NumeroDaAaB(ByVal first As Integer, ByVal last As Integer, ByVal value As Integer) As Integer
+        Dim span As Integer = last - first + 1
+        Return first + (((value - first) Mod span) + span) Mod span
+    End Function
+
     ''' <summary>False for 0, True for any other value: the reverse of BoolToInt01.</summary>
     Public Function Int01ToBool(ByVal value As Integer) As Boolean
         Return value <> 0
