@@ -65,13 +65,13 @@ Partial Public Class Calibration
                     limiticalcolati(OGGETTI_ARRAY(indice_oggetto).tipo) = 0
                     Return True
                 End If
-                fattore = CType(OGGETTI_ARRAY(indice_oggetto).riga(4), RigaClass).ZN2
+                fattore = CType(OGGETTI_ARRAY(indice_oggetto).riga(4), RigaClass).ParaDes2
                 ' A zero factor is treated as 1 so the final division stays defined.
                 If fattore = 0 Then fattore = 1
                 unita_di_misura = 17000000
                 ' Example: CC=1000, DD=500, ZN1=9, factor 1 gives 17000000*500/(1000*512) =
                 ' 16601.5625.
-                limiticalcolati(OGGETTI_ARRAY(indice_oggetto).tipo) = (unita_di_misura * DD) / ((CC) * (2 ^ (CType(OGGETTI_ARRAY(indice_oggetto).riga(4), RigaClass).ZN1))) / fattore
+                limiticalcolati(OGGETTI_ARRAY(indice_oggetto).tipo) = (unita_di_misura * DD) / ((CC) * (2 ^ (CType(OGGETTI_ARRAY(indice_oggetto).riga(4), RigaClass).ParaDes1))) / fattore
 
             Case constTipoOggettoLF
 
@@ -96,14 +96,14 @@ Partial Public Class Calibration
                     limiticalcolati(OGGETTI_ARRAY(indice_oggetto).tipo) = 0
                     Return True
                 End If
-                fattore = CType(OGGETTI_ARRAY(indice_oggetto).riga(4), RigaClass).ZN2
+                fattore = CType(OGGETTI_ARRAY(indice_oggetto).riga(4), RigaClass).ParaDes2
                 If fattore = 0 Then fattore = 1
                 unita_di_misura = 17000000
-                limiticalcolati(OGGETTI_ARRAY(indice_oggetto).tipo) = (unita_di_misura * DD) / ((CC) * (2 ^ (CType(OGGETTI_ARRAY(indice_oggetto).riga(4), RigaClass).ZN1))) / fattore
+                limiticalcolati(OGGETTI_ARRAY(indice_oggetto).tipo) = (unita_di_misura * DD) / ((CC) * (2 ^ (CType(OGGETTI_ARRAY(indice_oggetto).riga(4), RigaClass).ParaDes1))) / fattore
                 unita_di_misura2 = 3840000000           '3.84GHz
                 ' With the same numbers the second term is 3840000000/(1000*512) = 7500. The
                 ' LF limit is then 16601.5625 + 7500 = 24101.5625.
-                limiticalcolati(OGGETTI_ARRAY(indice_oggetto).tipo) = (unita_di_misura2) / ((CC) * (2 ^ (CType(OGGETTI_ARRAY(indice_oggetto).riga(4), RigaClass).ZN1))) / fattore + limiticalcolati(OGGETTI_ARRAY(indice_oggetto).tipo)
+                limiticalcolati(OGGETTI_ARRAY(indice_oggetto).tipo) = (unita_di_misura2) / ((CC) * (2 ^ (CType(OGGETTI_ARRAY(indice_oggetto).riga(4), RigaClass).ParaDes1))) / fattore + limiticalcolati(OGGETTI_ARRAY(indice_oggetto).tipo)
 
 
             Case constTipoOggettoCD
@@ -123,7 +123,7 @@ Partial Public Class Calibration
                 Y_unito = Y_disgiunto(1) * 256 + Y_disgiunto(0)
                 ' Y_unito is built from bytes, so it starts non-negative. CODIFICATO forces it
                 ' negative, and RIDONDANZA leaves it positive.
-                Select Case CType(OGGETTI_ARRAY(indice_oggetto).riga(3), RigaClass).XD1
+                Select Case CType(OGGETTI_ARRAY(indice_oggetto).riga(3), RigaClass).ParaDes3
                     Case constSegnoTipoCODIFICATO
                         Y_unito = -Abs(Y_unito)
                     Case constSegnoTipoRIDONDANZA
@@ -134,11 +134,11 @@ Partial Public Class Calibration
                 End Select
                 ' Example: D_T=100, Y=25, XD2=1 gives 12.5, or (100-25)/10 = 7.5 when
                 ' CODIFICATO.
-                limiticalcolati(OGGETTI_ARRAY(indice_oggetto).tipo) = (D_T_unito + Y_unito) / (10 ^ (CType(OGGETTI_ARRAY(indice_oggetto).riga(3), RigaClass).XD2))
+                limiticalcolati(OGGETTI_ARRAY(indice_oggetto).tipo) = (D_T_unito + Y_unito) / (10 ^ (CType(OGGETTI_ARRAY(indice_oggetto).riga(3), RigaClass).ParaDes4))
             Case constTipoOggettoTC28, constTipoOggettoTC33, constTipoOggettoTC34, constTipoOggettoTC37, constTipoOggettoTC38, constTipoOggettoTC39, constTipoOggettoTC41
                 If Leggi_2_valori_per_limite(on_line_mode, OGGETTI_ARRAY(indice_oggetto), D_T_disgiunto, Y_disgiunto, DeviceName, iniziotabella, 0, assegnazione_a_vettore_tabella, Generica_Tabella_array_0based) = False Then Return False
                 Y_unito = Y_disgiunto(1) * 256 + Y_disgiunto(0)
-                Select Case CType(OGGETTI_ARRAY(indice_oggetto).riga(3), RigaClass).XD1
+                Select Case CType(OGGETTI_ARRAY(indice_oggetto).riga(3), RigaClass).ParaDes3
                     Case constSegnoTipoCODIFICATO
                         Y_unito = -Abs(Y_unito)
                     Case constSegnoTipoRIDONDANZA
@@ -147,7 +147,7 @@ Partial Public Class Calibration
                         Maschera1 = &HFFFF
                         CONV_COMP2_Limite_con_segno(Y_unito, Maschera1)
                 End Select
-                limiticalcolati(OGGETTI_ARRAY(indice_oggetto).tipo) = Y_unito / (10 ^ (CType(OGGETTI_ARRAY(indice_oggetto).riga(3), RigaClass).XD2))
+                limiticalcolati(OGGETTI_ARRAY(indice_oggetto).tipo) = Y_unito / (10 ^ (CType(OGGETTI_ARRAY(indice_oggetto).riga(3), RigaClass).ParaDes4))
             ' Unknown types return False and leave limiticalcolati unchanged.
             Case Else
                 Return False
