@@ -5,8 +5,8 @@ Imports System.Runtime.InteropServices
 ''' </summary>
 Public Module MessageModule
 
-    Private Declare Auto Function SendMessage Lib "user32" (ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As IntPtr
-    Private Declare Auto Function SendMessageCopy Lib "user32" Alias "SendMessage" (ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As IntPtr, ByRef lParam As COPYDATASTRUCT) As IntPtr
+    Private Declare Ansi Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As IntPtr
+    Private Declare Ansi Function SendMessageCopy Lib "user32" Alias "SendMessageA" (ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As IntPtr, ByRef lParam As COPYDATASTRUCT) As IntPtr
 
     Public Const WM_COPYDATA As Integer = &H4A
 
@@ -71,7 +71,7 @@ Public Module MessageModule
     ''' Appends a line to the program's log in the Logfiles folder; newLog starts the file again.
     ''' </summary>
     Public Sub WriteLog(ByVal message As String, ByVal newLog As Boolean)
-        Dim logFile As String = Directory_Log_File_ECT() & "\" & Process.GetCurrentProcess().ProcessName & ".log"
+        Dim logFile As String = Directory_Log_File_ECT() & "\" & CurrentProcessName & ".log"
         Dim line As String = Now.ToString("yyyy/MM/dd HH:mm:ss.fff") & " " & message & vbCrLf
         Try
             If newLog Then
