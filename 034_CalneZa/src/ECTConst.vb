@@ -30,22 +30,26 @@ Public Module ECTConst
     Public Const filtroCSV As String = "CSV file (*.CSV)|*.CSV"
 
     ''' <summary>
-    ''' Where a variable's address comes from: 1 a fixed address, 2 an index in the device's
-    ''' static table, 3 a factory (ELF symbol) name. The parts name these kinds in several ways;
-    ''' each name below stands for one of them or for a kind of its own.
+    ''' Where a variable's address comes from: 1 a fixed memory address, 2 an index in the
+    ''' device's static table (written "*n"), 3 a factory (ELF symbol) name. The parts name these
+    ''' three kinds in many ways, and every such name stands for one of them; the other names are
+    ''' kinds of their own. 0 is no address.
     ''' </summary>
     Public Enum AddressType
         VOID = 0
+        TYPE_GENERIC = 1
         ABSOLUTE_ADDRESS = 1
         Absolute = 1
         AbsoluteAddress = 1
+        AbsoluteFromELF = 1
         At_Fisic_Address = 1
         FixedIndirizzoAssoluto = 1
         fixed_address_type = 1
-        PRG_fixedAddress = 1
-        ParolaPura = 1
+        INFO_ADDRESS_DIRECT = 1
         Numeric = 1
         address = 1
+        TYPE_SPECIAL_INDEXED = 2
+        SCOAddress = 2
         ADDRESS_STATIC_TABLE = 2
         At_Static_Table = 2
         StaticTable = 2
@@ -59,44 +63,41 @@ Public Module ECTConst
         ECU_StaticTable_simple = 2
         INFO_ADDRESS_STATIC = 2
         TABADR = 2
+        PRG_fixedAddress = 2
+        TYPE_FACTORY = 3
+        FACTORYAddress = 3
         ADDRESS_ELF = 3
         ELF_ADDRESS = 3
         ELF = 3
+        ELF_fixedAddress = 3
+        ELF_SingleValue = 3
         At_Factory_Name = 3
         FACTORY = 3
         FACTORY_NAME = 3
-        FACTORYAddress = 3
         FactoryName = 3
         FactoryNamed = 3
         FloatingIndirizzoFactoryName = 3
         INFO_ADDRESS_FACTORY = 3
-        TYPE_FACTORY = 3
         factory_address_type = 3
-        ELF_SingleValue = 3
-        AbsoluteFromELF = 4
-        ELF_fixedAddress = 4
-        INFO_ADDRESS_DIRECT = 5
-        CONSTADD = 6
+        ParolaPura = 4
+        CONSTADD = 5
+        Variable = 6
         FileOffset = 7
         FunctionTable = 8
         IEC61499Function = 9
         SourceDeviceAndFunction = 10
-        SCOAddress = 11
-        AddressMicroWareUser = 12
-        TYPE_GENERIC = 13
-        TYPE_SPECIAL_INDEXED = 14
-        Variable = 15
-        SlowEnum = 16
-        _api_Type_RealIndirect = 17
-        datasheet_address_type = 18
-        eCT_CalibrationItem = 19
-        BSEGxOFFS = 20
-        BSEGxOFFSxDEA = 21
-        DEA = 22
-        CAN = 23
-        ETH = 24
-        FLASH = 25
-        OPSTACK = 26
+        AddressMicroWareUser = 11
+        SlowEnum = 12
+        _api_Type_RealIndirect = 13
+        datasheet_address_type = 14
+        eCT_CalibrationItem = 15
+        BSEGxOFFS = 16
+        BSEGxOFFSxDEA = 17
+        DEA = 18
+        CAN = 19
+        ETH = 20
+        FLASH = 21
+        OPSTACK = 22
     End Enum
 
     ''' <summary>How a display control reads its channel.</summary>
