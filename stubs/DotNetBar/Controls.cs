@@ -15,15 +15,11 @@ namespace DevComponents.DotNetBar
         public eDotNetBarStyle Style { get; set; }
         public Color TextColor { get { return ForeColor; } set { ForeColor = value; } }
         public List<eShortcut> Shortcuts { get; } = new List<eShortcut>();
-        public string Tooltip { get; set; }
+        static readonly ToolTip tips = new ToolTip();
+        string tooltip;
+        public string Tooltip { get { return tooltip; } set { tooltip = value; tips.SetToolTip(this, value); } }
         public bool Checked { get; set; }
         public bool AutoCheckOnClick { get; set; }
-        public string OptionGroup { get; set; }
-        public string Symbol { get; set; }
-        public float SymbolSize { get; set; }
-        public Size ImageFixedSize { get; set; }
-        public string CommandParameter { get; set; }
-        public SubItemsCollection SubItems { get; } = new SubItemsCollection();
         protected override void OnClick(EventArgs e) { if (AutoCheckOnClick) Checked = !Checked; base.OnClick(e); }
     }
 
@@ -59,7 +55,7 @@ namespace DevComponents.DotNetBar
     /// <summary>A panel painted with its Style colours and text.</summary>
     public class PanelEx : Panel
     {
-        public PanelEx() { SetStyle(ControlStyles.ResizeRedraw, true); }
+        public PanelEx() { SetStyle(ControlStyles.ResizeRedraw, true); Style.Changed = Invalidate; }
         public ItemStyle Style { get; } = new ItemStyle();
         public ItemStyle StyleMouseDown { get; } = new ItemStyle();
         public ItemStyle StyleMouseOver { get; } = new ItemStyle();
@@ -288,15 +284,6 @@ namespace DevComponents.DotNetBar
         public event TabStripTabChangedEventHandler SelectedTabChanged;
         protected override void OnSelectedItemChanged(BaseItem oldItem, BaseItem newItem, eEventSource source)
         { SelectedTabChanged?.Invoke(this, new TabStripTabChangedEventArgs(oldItem as TabItem, newItem as TabItem, source)); }
-        public TabItem CreateTab(string text)
-        {
-            var panel = new TabControlPanel();
-            var tab = new TabItem { Text = text, AttachedControl = panel };
-            panel.TabItem = tab;
-            Controls.Add(panel);
-            tabs.Add(tab);
-            return tab;
-        }
     }
 
     public class SuperTabStripSelectedTabChangedEventArgs : EventArgs
@@ -386,15 +373,6 @@ namespace DevComponents.DotNetBar
         public event EventHandler<SuperTabStripSelectedTabChangedEventArgs> SelectedTabChanged;
         protected override void OnSelectedItemChanged(BaseItem oldItem, BaseItem newItem, eEventSource source)
         { SelectedTabChanged?.Invoke(this, new SuperTabStripSelectedTabChangedEventArgs(oldItem, newItem, source)); }
-        public SuperTabItem CreateTab(string text)
-        {
-            var panel = new SuperTabControlPanel();
-            var tab = new SuperTabItem { Text = text, AttachedControl = panel };
-            panel.TabItem = tab;
-            Controls.Add(panel);
-            tabs.Add(tab);
-            return tab;
-        }
     }
 
     /// <summary>Texts of the ribbon's own commands: plain strings.</summary>

@@ -16,7 +16,6 @@ namespace DevComponents.DotNetBar.Controls
         public object CheckValue { get { return Checked ? CheckValueChecked : CheckValueUnchecked; } set { Checked = Equals(value, CheckValueChecked) || (value is bool && (bool)value); } }
         public object CheckValueChecked { get; set; } = "Y";
         public object CheckValueUnchecked { get; set; } = "N";
-        public bool TextVisible { get; set; } = true;
         public Color TextColor { get { return ForeColor; } set { ForeColor = value; } }
         public void RecalcLayout() { PerformLayout(); }
     }
@@ -118,7 +117,6 @@ namespace DevComponents.DotNetBar.Controls
     public class ProgressBarX : ProgressBar
     {
         public ElementStyle BackgroundStyle { get; } = new ElementStyle();
-        public bool TextVisible { get; set; }
     }
 }
 

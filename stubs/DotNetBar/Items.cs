@@ -99,7 +99,7 @@ namespace DevComponents.DotNetBar
 
         public event EventHandler Click;
         protected virtual void OnClick(EventArgs e) { Click?.Invoke(this, e); }
-        public void RaiseClick() { OnClick(EventArgs.Empty); }
+        internal void RaiseClick() { OnClick(EventArgs.Empty); }
         public virtual void Refresh() { ToolItem?.Invalidate(); }
         public virtual BaseItem Copy() { return (BaseItem)MemberwiseClone(); }
         public override string ToString() { return Text ?? Name ?? base.ToString(); }
@@ -348,7 +348,6 @@ namespace DevComponents.DotNetBar
 
     public class RadialMenuItem : ButtonItem
     {
-        public bool TextVisible { get; set; } = true;
     }
 
     /// <summary>Radial menu colours: plain settings.</summary>

@@ -163,7 +163,7 @@ namespace DevComponents.DotNetBar
     }
 
     /// <summary>Rich tooltips shown as plain ToolTip text.</summary>
-    public class SuperTooltip : Component, IExtenderProvider
+    public class SuperTooltip : Component
     {
         readonly ToolTip tip = new ToolTip();
         readonly Dictionary<object, SuperTooltipInfo> infos = new Dictionary<object, SuperTooltipInfo>();
@@ -174,7 +174,6 @@ namespace DevComponents.DotNetBar
         public eTooltipColor DefaultFont { get; set; }
         public bool PositionBelowControl { get; set; }
         public string LicenseKey { get; set; }
-        public bool CanExtend(object extendee) { return extendee is Control || extendee is BaseItem; }
         public SuperTooltipInfo GetSuperTooltip(object item) { SuperTooltipInfo i; infos.TryGetValue(item, out i); return i; }
         public void SetSuperTooltip(object item, SuperTooltipInfo info)
         {

@@ -142,7 +142,7 @@ namespace DevComponents.DotNetBar.SuperGrid
         public object DataSource { get; set; }
 
         /// <summary>A new row with one empty cell per column, not yet added.</summary>
-        public GridRow NewRow() { var r = new GridRow { PendingPanel = this }; foreach (var c in Columns) r.Cells.Add(new GridCell(c.DefaultNewRowCellValue)); return r; }
+        public GridRow NewRow() { var r = new GridRow { PendingPanel = this }; foreach (var c in Columns) r.Cells.Add(new GridCell(null)); return r; }
         public GridRow NewRow(bool insert) { var r = NewRow(); if (insert) Rows.Add(r); return r; }
         public GridRow ActiveRow { get { return Owner == null ? null : Owner.CurrentGridRow(); } set { value?.SetActive(); } }
         public GridCell ActiveCell { get { return Owner == null ? null : Owner.CurrentGridCell(); } set { value?.SetActive(); } }
@@ -261,7 +261,6 @@ namespace DevComponents.DotNetBar.SuperGrid
         public bool Selected { get; set; }
         public bool IsSelected { get { return Selected; } set { Selected = value; } }
         public string DataPropertyName { get; set; }
-        public object DefaultNewRowCellValue { get; set; }
         public int DisplayIndex { get; set; }
         public CellVisualStyles CellStyles { get; } = new CellVisualStyles();
         public ColumnHeaderVisualStyles HeaderStyles { get; } = new ColumnHeaderVisualStyles();
@@ -285,25 +284,15 @@ namespace DevComponents.DotNetBar.SuperGrid
         public GridEventArgs(GridPanel gridPanel) { GridPanel = gridPanel; }
         public GridPanel GridPanel { get; }
     }
-    public class GridCancelEventArgs : GridEventArgs
-    {
-        public GridCancelEventArgs(GridPanel gridPanel) : base(gridPanel) { }
-        public bool Cancel { get; set; }
-    }
     public class GridCellEventArgs : GridEventArgs
     {
         public GridCellEventArgs(GridPanel gridPanel, GridCell gridCell) : base(gridPanel) { GridCell = gridCell; }
         public GridCell GridCell { get; }
     }
-    public class GridCellClickEventArgs : GridCellEventArgs
+    public class GridCellDoubleClickEventArgs : GridCellEventArgs
     {
-        public GridCellClickEventArgs(GridPanel gridPanel, GridCell gridCell, MouseEventArgs e) : base(gridPanel, gridCell) { MouseEventArgs = e; }
+        public GridCellDoubleClickEventArgs(GridPanel gridPanel, GridCell gridCell, MouseEventArgs e) : base(gridPanel, gridCell) { MouseEventArgs = e; }
         public MouseEventArgs MouseEventArgs { get; }
-        public bool Cancel { get; set; }
-    }
-    public class GridCellDoubleClickEventArgs : GridCellClickEventArgs
-    {
-        public GridCellDoubleClickEventArgs(GridPanel gridPanel, GridCell gridCell, MouseEventArgs e) : base(gridPanel, gridCell, e) { }
     }
     public class GridCellValidatedEventArgs : GridCellEventArgs
     {
@@ -321,9 +310,10 @@ namespace DevComponents.DotNetBar.SuperGrid
         public GridCell OldActiveCell { get; }
         public GridCell NewActiveCell { get; }
     }
-    public class GridBeforeExpandEventArgs : GridCancelEventArgs
+    public class GridBeforeExpandEventArgs : GridEventArgs
     {
         public GridBeforeExpandEventArgs(GridPanel gridPanel, GridContainer container) : base(gridPanel) { GridContainer = container; }
+        public bool Cancel { get; set; }
         public GridContainer GridContainer { get; }
     }
     public class GridScrollEventArgs : GridEventArgs
