@@ -110,23 +110,27 @@ Public Module ECTConst
         eST_AdimitOnlyEngineeringRel = 4
     End Enum
 
-    ''' <summary>The state of a calibration array while it is read and shown.</summary>
+    ''' <summary>
+    ''' The state of a calibration array while it is set up, read and shown. A table goes
+    ''' STATIC_OFF, WAIT_CALIB_ARRAY_PREF_SETTINGS, WAIT_NUM_COL_GRIDS, one step a refresh, and is
+    ''' then RUNNING, shown and coherent with the device; lowering it to 2 makes it read again.
+    ''' </summary>
     Public Enum ArrayStabilitylevels
         None = 0
-        RUNNING = 1
-        STATIC_OFF = 2
-        WAIT_CALIB_ARRAY_PREF_SETTINGS = 3
-        WAIT_NUM_COL_GRIDS = 4
-        ARRAY_PARTIALLY_IN_PROGRESS = 5
-        Mostrata_Tabella_Coerente_Corrente = 6
-        Stable = 7
-        Statica = 8
-        Disordered = 9
-        Corrupted = 10
-        Array_Valid_None = 11
-        Array_Valid_Total = 12
-        minima = 13
-        media = 14
+        STATIC_OFF = 0
+        WAIT_CALIB_ARRAY_PREF_SETTINGS = 1
+        WAIT_NUM_COL_GRIDS = 2
+        RUNNING = 3
+        Mostrata_Tabella_Coerente_Corrente = 3
+        ARRAY_PARTIALLY_IN_PROGRESS = 4
+        Stable = 5
+        Statica = 6
+        Disordered = 7
+        Corrupted = 8
+        Array_Valid_None = 9
+        Array_Valid_Total = 10
+        minima = 11
+        media = 12
     End Enum
 
     ''' <summary>What a display item shows.</summary>
