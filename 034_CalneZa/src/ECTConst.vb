@@ -133,18 +133,18 @@ Public Module ECTConst
         media = 12
     End Enum
 
-    ''' <summary>What a display item shows.</summary>
+    ''' <summary>What a display control shows: its CtrlWinClass.tipo code.</summary>
     Public Enum Informations
-        INFO_VALUE = 0
         INFO_TEXT = 1
-        INFO_LED = 2
-        INFO_GAUGE_CIRCULAR = 3
-        INFO_SLIDER = 4
-        INFO_MEMORY_ADDRESS = 5
-        INFO_MEMORY_mdV = 6
-        INFO_CALIBRATION_VALUE = 7
-        INFO_CALIBRATION_TWODCURVE = 8
-        INFO_CALIBRATION_MAPS = 9
+        INFO_VALUE = 2
+        INFO_LED = 4
+        INFO_GAUGE_CIRCULAR = 5
+        INFO_SLIDER = 6
+        INFO_MEMORY_ADDRESS = 11
+        INFO_MEMORY_mdV = 13
+        INFO_CALIBRATION_VALUE = 103
+        INFO_CALIBRATION_TWODCURVE = 104
+        INFO_CALIBRATION_MAPS = 105
     End Enum
 
     ''' <summary>Kinds of calibration element, by the code the device files give them.</summary>
