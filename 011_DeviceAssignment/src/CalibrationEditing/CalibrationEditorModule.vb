@@ -781,7 +781,7 @@ Namespace CalibrationEditing
                                 Valori(pageIndex) = (array_byte(indexX - 1))
                             Next
 
-                            MainMenuStartup.ServerNodes(0).ECTCommObj.SCO_WriteCAN_ArrayBytes_Versioni(deviceKey, IndirizzoMassimoAttuale + AccumuloAddress, Valori, 1, NBytesCorrenteInvio)
+                            MainMenuStartup.ServerNodes(0).ECTCommObj.SCO_WriteCAN_ArrayBytes_Versioni(deviceKey, CULng(IndirizzoMassimoAttuale + AccumuloAddress), Valori, 1, NBytesCorrenteInvio)
                             AccumuloAddress += NBytesCorrenteInvio
                             ' Each piece waits for a full page's delay, including a shorter last
                             ' piece.
@@ -791,7 +791,7 @@ Namespace CalibrationEditing
                         ReDim Valori(1)
                         For indexX = 1 To len
                             Valori(1) = (array_byte(indexX - 1))
-                            MainMenuStartup.ServerNodes(0).ECTCommObj.SCO_WriteCAN_ArrayBytes_Versioni(deviceKey, IndirizzoMassimoAttuale + (indexX - 1), Valori, 1, 1)
+                            MainMenuStartup.ServerNodes(0).ECTCommObj.SCO_WriteCAN_ArrayBytes_Versioni(deviceKey, CULng(IndirizzoMassimoAttuale + (indexX - 1)), Valori, 1, 1)
                             TimeModule.msPause(CShort(ByteUpdateDelay))
                         Next
 

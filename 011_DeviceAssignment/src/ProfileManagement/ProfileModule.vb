@@ -415,7 +415,7 @@ Module ProfileModule
                     EnsureProfileDatabase()
                 Else
 
-                    Dim Profiles() As ELVENODbModule.Profiledata = GetRecentProfiles(1)
+                    Dim Profiles() As EFIDbModule.Profiledata = GetRecentProfiles(1)
 
                     If Profiles.Length > 0 Then
                         nome_profilo = Profiles(0).nameP
@@ -484,9 +484,9 @@ Module ProfileModule
         If Not File.Exists(filedb) Then
             ' non c'è, copia il database modello
 
-            If File.Exists(ELVENODbModule.GetSettingsTemplateDatabasename()) Then
+            If File.Exists(EFIDbModule.GetSettingsTemplateDatabasename()) Then
                 Try
-                    My.Computer.FileSystem.CopyFile(ELVENODbModule.GetSettingsTemplateDatabasename(), filedb, True)
+                    My.Computer.FileSystem.CopyFile(EFIDbModule.GetSettingsTemplateDatabasename(), filedb, True)
                 Catch ex As Exception
                     CommonModuleAC.SuperDebugPrint("catch: " & ex.Message)
                 End Try
@@ -803,10 +803,10 @@ Module ProfileModule
 
     End Sub
 
-    Public Function GetRecentProfiles(ByVal nr_file_voluti As Integer) As ELVENODbModule.Profiledata()
+    Public Function GetRecentProfiles(ByVal nr_file_voluti As Integer) As EFIDbModule.Profiledata()
         ' nr_file_voluti must be at least 1 whenever the table has named rows; with 0 the array is
         ' empty and the first write to aProfile(0) throws.
-        Dim aProfile(nr_file_voluti - 1) As ELVENODbModule.Profiledata
+        Dim aProfile(nr_file_voluti - 1) As EFIDbModule.Profiledata
         Dim idxProfile As Integer = -1
 
         Dim m_dtMain As DataTable = GetProfileTable()
@@ -881,9 +881,9 @@ Module ProfileModule
 
         ' An existing .PDBX is never replaced. A missing template or a failed copy exits silently.
         If Not File.Exists(path_nome & Chr(92) & nome_fuori_comando & ".PDBX") Then
-            If File.Exists(ELVENODbModule.GetSettingsTemplateDatabasename()) Then
+            If File.Exists(EFIDbModule.GetSettingsTemplateDatabasename()) Then
                 Try
-                    My.Computer.FileSystem.CopyFile(ELVENODbModule.GetSettingsTemplateDatabasename(), path_nome & Chr(92) & nome_fuori_comando & ".PDBX", True)
+                    My.Computer.FileSystem.CopyFile(EFIDbModule.GetSettingsTemplateDatabasename(), path_nome & Chr(92) & nome_fuori_comando & ".PDBX", True)
                 Catch ex As Exception
                     Exit Sub
                 End Try
