@@ -32,6 +32,18 @@ Public Module ProcessAndWindowModule
     End Function
 
     ''' <summary>
+    ''' The name of a listed process, or "" once it has ended: a process can end between the listing
+    ''' and the read, and its name then cannot be read.
+    ''' </summary>
+    Private Function RunningProcessName(ByVal p As Process) As String
+        Try
+            Return p.ProcessName
+        Catch ex As InvalidOperationException
+            Return ""
+        End Try
+    End Function
+
+    ''' <summary>
     ''' Matches when a running process name starts with the mapped name, ignoring case, so longer
     ''' names with the same prefix also match.
     ''' </summary>
@@ -41,7 +53,7 @@ Public Module ProcessAndWindowModule
         p = New Process
         arrayProc = Process.GetProcesses()
         For Each p In arrayProc
-            If p.ProcessName.ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
+            If RunningProcessName(p).ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
 
                 Return True
 
@@ -60,7 +72,7 @@ Public Module ProcessAndWindowModule
         p = New Process
         arrayProc = Process.GetProcesses()
         For Each p In arrayProc
-            If p.ProcessName.ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
+            If RunningProcessName(p).ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
 
                 Return FilteredFindWindow(lpClassName, lpWindowName, TrueFindWindow)
 
@@ -79,7 +91,7 @@ Public Module ProcessAndWindowModule
         p = New Process
         arrayProc = Process.GetProcesses()
         For Each p In arrayProc
-            If p.ProcessName.ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
+            If RunningProcessName(p).ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
                 Return_List.Add(FilteredFindWindow(lpClassName, lpWindowName, TrueFindWindow))
             End If
         Next
@@ -124,7 +136,7 @@ Public Module ProcessAndWindowModule
         p = New Process
         arrayProc = Process.GetProcesses()
         For Each pp In arrayProc
-            If pp.ProcessName.ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
+            If RunningProcessName(pp).ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
 
                 pp.Kill()
                 Exit Sub
@@ -141,7 +153,7 @@ Public Module ProcessAndWindowModule
         For Each pp In arrayProc
             ' ProcessName is not upper-cased here, so a caller passing lower-case letters matches
             ' nothing.
-            If pp.ProcessName.ToUpper.StartsWith(ProcessName) Then
+            If RunningProcessName(pp).ToUpper.StartsWith(ProcessName) Then
 
                 pp.Kill()
                 Exit Sub
@@ -158,7 +170,7 @@ Public Module ProcessAndWindowModule
         arrayProc = Process.GetProcesses()
         For Each pp In arrayProc
             ' ProcessName must be upper case. Only the first match is examined.
-            If pp.ProcessName.ToUpper.StartsWith(ProcessName) Then
+            If RunningProcessName(pp).ToUpper.StartsWith(ProcessName) Then
 
                 Try
                     ' If the module list cannot be read, ApplicationPath stays empty and
