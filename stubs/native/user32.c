@@ -41,3 +41,8 @@ void *PostMessageA(void *hWnd, int msg, int wParam, int lParam) { (void)hWnd; (v
 short GetKeyState(int virtKey) { (void)virtKey; return 0; }
 short GetAsyncKeyState(int vKey) { (void)vKey; return 0; }
 int GetForegroundWindow(void) { return 0; }
+/* Placing a window (the input box keeps itself topmost): the windows of this process belong to
+ * Mono's own window system, so nothing is moved; the call reports success. */
+int SetWindowPos(void *hWnd, void *after, int x, int y, int cx, int cy, unsigned int flags) {
+    (void)hWnd; (void)after; (void)x; (void)y; (void)cx; (void)cy; (void)flags; return 1;
+}
