@@ -20,11 +20,13 @@ Public Class MainMenuStart
 
     Public Sub New()
         Dim source As String = Path.Combine(AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data")
+        ' User is a link to USER: it is made again, not copied.
+        Dim link As String = Path.Combine(source, "User")
         For Each dir As String In Directory.GetDirectories(source, "*", SearchOption.AllDirectories)
-            If Path.GetFileName(dir) <> "User" Then Directory.CreateDirectory(dir.Replace(source, DataDir))
+            If Not dir.StartsWith(link) Then Directory.CreateDirectory(dir.Replace(source, DataDir))
         Next
         For Each file As String In Directory.GetFiles(source, "*", SearchOption.AllDirectories)
-            If Not file.Contains(Path.DirectorySeparatorChar & "User" & Path.DirectorySeparatorChar) Then System.IO.File.Copy(file, file.Replace(source, DataDir))
+            If Not file.StartsWith(link) Then System.IO.File.Copy(file, file.Replace(source, DataDir))
         Next
         Process.Start("ln", "-s USER """ & Path.Combine(DataDir, "User") & """").WaitForExit()
         Environment.CurrentDirectory = DataDir
@@ -61,7 +63,7 @@ Public Class MainMenuStart
                                            timer.Stop()
                                            Dim box As Object = f
                                            box.Testo.Text = text
-                                           f.AcceptButton.PerformClick()
+                                           box._comandi_0.PerformClick()
                                            Exit For
                                        ElseIf f.Modal AndAlso text = "Yes" Then
                                            timer.Stop()
@@ -103,13 +105,13 @@ Public Class MainMenuTests
         profiles.ListaNomi.Text = "TESTA"
         MainMenuStart.AnswerNextDialog("TESTB")
         profiles.DuplicateProfileFolder(profiles, profiles.ListaNomi)
-        Assert.True(File.Exists(Path.Combine(ProfileDir("TESTB"), "TESTA.PDBX")))
+        Assert.True(File.Exists(Path.Combine(ProfileDir("TESTB"), "TESTB.PDBX")))
 
         profiles.ListaNomi.Text = "TESTB"
         MainMenuStart.AnswerNextDialog("TESTC")
         profiles.RenameProfileFolder(profiles, profiles.ListaNomi)
         Assert.False(Directory.Exists(ProfileDir("TESTB")))
-        Assert.True(Directory.Exists(ProfileDir("TESTC")))
+        Assert.True(File.Exists(Path.Combine(ProfileDir("TESTC"), "TESTC.PDBX")))
 
         profiles.ListaNomi.Text = "TESTC"
         MainMenuStart.AnswerNextDialog("Yes")
@@ -146,9 +148,10 @@ Public Class MainMenuTests
         Assert.True(System.IO.File.Exists(file))
         Assert.True(WorkspaceManager.ValidateWorkspaceFile(file))
         ' A workspace of a profile that is not there does not validate.
-        System.IO.File.WriteAllText(file, System.IO.File.ReadAllText(file).Replace(">" & MainMenuStartup.CurrentProfileName & "<", ">NOSUCHPROFILE<"))
+        Dim other As String = Path.Combine(start.DataDir, "Workspace", "W2.XML")
+        System.IO.File.WriteAllText(other, System.IO.File.ReadAllText(file).Replace(">" & MainMenuStartup.CurrentProfileName & "<", ">NOSUCHPROFILE<"))
         MainMenuStart.AnswerNextDialog("Yes")
-        Assert.False(WorkspaceManager.ValidateWorkspaceFile(file))
+        Assert.False(WorkspaceManager.ValidateWorkspaceFile(other))
     End Sub
 
     <Fact>
