@@ -21,6 +21,33 @@ namespace DevComponents.DotNetBar
         public bool Checked { get; set; }
         public bool AutoCheckOnClick { get; set; }
         protected override void OnClick(EventArgs e) { if (AutoCheckOnClick) Checked = !Checked; base.OnClick(e); }
+        protected override void OnHandleCreated(EventArgs e) { base.OnHandleCreated(e); ShortcutFilter.Buttons.Add(this); }
+        protected override void OnHandleDestroyed(EventArgs e) { ShortcutFilter.Buttons.Remove(this); base.OnHandleDestroyed(e); }
+
+        /// <summary>Clicks a visible, enabled button of the active form when one of its Shortcuts is pressed.</summary>
+        sealed class ShortcutFilter : IMessageFilter
+        {
+            internal static readonly HashSet<ButtonX> Buttons = new HashSet<ButtonX>();
+            static ShortcutFilter() { Application.AddMessageFilter(new ShortcutFilter()); }
+            public bool PreFilterMessage(ref Message m)
+            {
+                if (m.Msg != 0x100 && m.Msg != 0x104) return false;
+                Keys key = (Keys)(int)m.WParam.ToInt64() | Control.ModifierKeys;
+                foreach (var b in Buttons.ToList())
+                {
+                    if (!b.Visible || !b.Enabled || b.FindForm() != Form.ActiveForm) continue;
+                    if (b.Shortcuts.Any(s => ToKeys(s) == key)) { b.PerformClick(); return true; }
+                }
+                return false;
+            }
+            static Keys ToKeys(eShortcut s)
+            {
+                string n = s.ToString();
+                Keys k;
+                if (n.StartsWith("Ctrl") && Enum.TryParse(n.Substring(4), out k)) return Keys.Control | k;
+                return Enum.TryParse(n, out k) ? k : Keys.None;
+            }
+        }
     }
 
     public class LabelX : Label
