@@ -154,7 +154,6 @@ namespace DevComponents.AdvTree
         public void Toggle() { View.Toggle(); }
         public void EnsureVisible() { View.EnsureVisible(); }
         public void Remove() { Collection?.Remove(this); }
-        public Node Copy() { var n = new Node(); n.Cells.Clear(); foreach (var c in Cells) n.Cells.Add(new Cell(c.Text) { Name = c.Name, Tag = c.Tag }); n.Tag = Tag; n.DataKey = DataKey; n.Name = Name; n.Style = Style; return n; }
         internal void Detach() { if (Collection != null) Collection.Remove(this); }
         /// <summary>Shows the cells' text (separated when there are columns) and the style's colours.</summary>
         internal virtual void UpdateView()

@@ -195,7 +195,7 @@ namespace DevComponents.DotNetBar
         protected void Hook(SubItemsCollection items) { items.Changed = Rebuild; }
         protected override void OnControlAdded(ControlEventArgs e) { base.OnControlAdded(e); if (e.Control != Header) { Header.SendToBack(); if (PanelOf(selected) != e.Control && TabItems.Any(t => PanelOf(t) == e.Control)) e.Control.Visible = false; } }
 
-        internal IEnumerable<BaseItem> TabItems { get { return HostItems.Where(i => PanelOf(i) != null || i is TabItem || i is SuperTabItem || i is RibbonTabItem); } }
+        internal IEnumerable<BaseItem> TabItems { get { return HostItems.Where(i => PanelOf(i) != null || i is TabItem || i is SuperTabItem || i is RibbonTabItem || i is DockContainerItem); } }
 
         internal void Rebuild()
         {
@@ -531,6 +531,20 @@ namespace DevComponents.DotNetBar
         public bool PaddingLeft { get; set; }
     }
 
+
+    /// <summary>Keeps the bars of a form or user control.</summary>
+    public class DotNetBarManager : Component
+    {
+        public DotNetBarManager() { }
+        public DotNetBarManager(IContainer container) { container?.Add(this); }
+        public List<Bar> Bars { get; } = new List<Bar>();
+    }
+
+    /// <summary>A docking area: a panel that its bars dock into.</summary>
+    public class DockSite : Panel
+    {
+        public void RecalcLayout() { PerformLayout(); }
+    }
 
     public class NavigationPanePanel : PanelEx
     {

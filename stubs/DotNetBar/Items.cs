@@ -101,7 +101,6 @@ namespace DevComponents.DotNetBar
         protected virtual void OnClick(EventArgs e) { Click?.Invoke(this, e); }
         internal void RaiseClick() { OnClick(EventArgs.Empty); }
         public virtual void Refresh() { ToolItem?.Invalidate(); }
-        public virtual BaseItem Copy() { return (BaseItem)MemberwiseClone(); }
         public override string ToString() { return Text ?? Name ?? base.ToString(); }
         protected override void Dispose(bool disposing) { if (disposing) ToolItem?.Dispose(); base.Dispose(disposing); }
     }
