@@ -191,6 +191,8 @@ namespace DevComponents.DotNetBar
         /// <summary>The panel a tab item shows, or null for a plain item.</summary>
         protected virtual Control PanelOf(BaseItem item) { return null; }
         protected virtual void OnSelectedItemChanged(BaseItem oldItem, BaseItem newItem, eEventSource source) { }
+        /// <summary>Adds buttons of the host's own (after the items) to the header.</summary>
+        protected virtual void AddHeaderButtons() { }
 
         protected void Hook(SubItemsCollection items) { items.Changed = Rebuild; }
         protected override void OnControlAdded(ControlEventArgs e) { base.OnControlAdded(e); if (e.Control != Header) { Header.SendToBack(); if (PanelOf(selected) != e.Control && TabItems.Any(t => PanelOf(t) == e.Control)) e.Control.Visible = false; } }
@@ -205,6 +207,7 @@ namespace DevComponents.DotNetBar
             {
                 Header.Items.Clear();
                 SubItemsCollection.Fill(Header.Items, HostItems);
+                AddHeaderButtons();
                 foreach (var t in TabItems)
                 {
                     t.ToolItem.Click -= TabClicked; t.ToolItem.Click += TabClicked;
@@ -369,7 +372,15 @@ namespace DevComponents.DotNetBar
         public BaseItem SelectedTab { get { return SelectedItem; } set { SelectedItem = value; } }
         public int SelectedTabIndex { get { return SelectedItem == null ? -1 : tabs.IndexOf(SelectedItem); } set { if (value >= 0 && value < tabs.Count) SelectedItem = tabs[value]; } }
         public bool AutoSelectAttachedControl { get; set; }
-        public bool TabCloseButtonHot { get; set; }
+        public Image TabCloseButtonHot { get; set; }
+        /// <summary>With CloseButtonOnTabsVisible, a close button at the end of the strip closes the selected tab.</summary>
+        protected override void AddHeaderButtons()
+        {
+            if (!CloseButtonOnTabsVisible) return;
+            var close = new ToolStripButton("\u00D7") { Alignment = ToolStripItemAlignment.Right, ToolTipText = "Close" };
+            close.Click += (s, e) => { if (SelectedTab != null) CloseTab(SelectedTab); };
+            Header.Items.Add(close);
+        }
         public SuperTabControlBox ControlBox { get; } = new SuperTabControlBox();
         public event EventHandler<SuperTabStripSelectedTabChangedEventArgs> SelectedTabChanged;
         public event EventHandler<ItemRemovedEventArgs> ItemRemoved;
