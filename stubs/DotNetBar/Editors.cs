@@ -200,12 +200,6 @@ namespace DevComponents.Editors
 
 namespace DevComponents.Editors.DateTimeAdv
 {
-    public class DateTimeInput : DateTimePicker, ISupportInitialize
-    {
-        public DevComponents.DotNetBar.ElementStyle BackgroundStyle { get; } = new DevComponents.DotNetBar.ElementStyle();
-        public DevComponents.DotNetBar.InputButtonSettings ButtonFreeText { get; } = new DevComponents.DotNetBar.InputButtonSettings();
-        public DevComponents.DotNetBar.eDotNetBarStyle Style { get; set; }
-        public void BeginInit() { }
-        public void EndInit() { }
-    }
+    /// <summary>Gives the namespace that the parts import (C# needs a type in it); nothing else lives here.</summary>
+    internal static class NamespaceDoc { }
 }
