@@ -471,12 +471,38 @@ namespace DevComponents.DotNetBar.SuperGrid
                     if (r.ReadOnly) r.ViewRow.ReadOnly = true;
                     for (int i = 0; i < r.Cells.Count && i < view.Columns.Count; i++) Paint(r.Cells[i], r.ViewRow.Cells[i]);
                 }
+                if (primary.EnableCellMerging) ShowMerges();
                 view.ClearSelection();
                 foreach (var r in selected) if (r.ViewRow != null && r.ViewRow.DataGridView == view) r.ViewRow.Selected = true;
                 if (current != null && current.View != null && current.View.Visible) view.CurrentCell = current.View;
             }
             finally { syncing = false; }
         }
+
+        /// <summary>Runs of equal values down a column of the panel's rows merge: the handler of UpdateCellDisplayRanges may drop some,
+        /// and each kept run shows its value in its first row only.</summary>
+        void ShowMerges()
+        {
+            var rows = primary.Rows.OfType<GridRow>().ToList();
+            foreach (var cell in rows.SelectMany(r => r.Cells)) cell.Merged = false;
+            var ranges = new List<CellRange>();
+            for (int c = 0; c < primary.Columns.Count; c++)
+                for (int start = 0, end; start < rows.Count; start = end + 1)
+                {
+                    string v = Value(rows[start], c);
+                    for (end = start; end + 1 < rows.Count && Value(rows[end + 1], c) == v; end++) { }
+                    if (end > start && (v != "" || primary.AllowNullCellMerge)) ranges.Add(new CellRange(start, end, c, c));
+                }
+            UpdateCellDisplayRanges?.Invoke(this, new GridUpdateCellDisplayRangesEventArgs(primary, ranges));
+            foreach (var range in ranges)
+                for (int r = range.RowStart; r <= range.RowEnd; r++)
+                {
+                    var cell = rows[r].Cells[range.ColumnStart];
+                    cell.Merged = true;
+                    if (r > range.RowStart && cell.View != null) cell.View.Value = null;
+                }
+        }
+        static string Value(GridRow r, int column) { return column < r.Cells.Count ? Convert.ToString(r.Cells[column].Value) : ""; }
 
         static IEnumerable<GridRow> VisibleRows(GridContainer c, int depth)
         {
