@@ -21,6 +21,33 @@ namespace DevComponents.DotNetBar
         public bool Checked { get; set; }
         public bool AutoCheckOnClick { get; set; }
         protected override void OnClick(EventArgs e) { if (AutoCheckOnClick) Checked = !Checked; base.OnClick(e); }
+        protected override void OnHandleCreated(EventArgs e) { base.OnHandleCreated(e); ShortcutFilter.Buttons.Add(this); }
+        protected override void OnHandleDestroyed(EventArgs e) { ShortcutFilter.Buttons.Remove(this); base.OnHandleDestroyed(e); }
+
+        /// <summary>Clicks a visible, enabled button of the active form when one of its Shortcuts is pressed.</summary>
+        sealed class ShortcutFilter : IMessageFilter
+        {
+            internal static readonly HashSet<ButtonX> Buttons = new HashSet<ButtonX>();
+            static ShortcutFilter() { Application.AddMessageFilter(new ShortcutFilter()); }
+            public bool PreFilterMessage(ref Message m)
+            {
+                if (m.Msg != 0x100 && m.Msg != 0x104) return false;
+                Keys key = (Keys)(int)m.WParam.ToInt64() | Control.ModifierKeys;
+                foreach (var b in Buttons.ToList())
+                {
+                    if (!b.Visible || !b.Enabled || b.FindForm() != Form.ActiveForm) continue;
+                    if (b.Shortcuts.Any(s => ToKeys(s) == key)) { b.PerformClick(); return true; }
+                }
+                return false;
+            }
+            static Keys ToKeys(eShortcut s)
+            {
+                string n = s.ToString();
+                Keys k;
+                if (n.StartsWith("Ctrl") && Enum.TryParse(n.Substring(4), out k)) return Keys.Control | k;
+                return Enum.TryParse(n, out k) ? k : Keys.None;
+            }
+        }
     }
 
     public class LabelX : Label
@@ -164,11 +191,13 @@ namespace DevComponents.DotNetBar
         /// <summary>The panel a tab item shows, or null for a plain item.</summary>
         protected virtual Control PanelOf(BaseItem item) { return null; }
         protected virtual void OnSelectedItemChanged(BaseItem oldItem, BaseItem newItem, eEventSource source) { }
+        /// <summary>Adds buttons of the host's own (after the items) to the header.</summary>
+        protected virtual void AddHeaderButtons() { }
 
         protected void Hook(SubItemsCollection items) { items.Changed = Rebuild; }
         protected override void OnControlAdded(ControlEventArgs e) { base.OnControlAdded(e); if (e.Control != Header) { Header.SendToBack(); if (PanelOf(selected) != e.Control && TabItems.Any(t => PanelOf(t) == e.Control)) e.Control.Visible = false; } }
 
-        internal IEnumerable<BaseItem> TabItems { get { return HostItems.Where(i => PanelOf(i) != null || i is TabItem || i is SuperTabItem || i is RibbonTabItem); } }
+        internal IEnumerable<BaseItem> TabItems { get { return HostItems.Where(i => PanelOf(i) != null || i is TabItem || i is SuperTabItem || i is RibbonTabItem || i is DockContainerItem); } }
 
         internal void Rebuild()
         {
@@ -178,6 +207,7 @@ namespace DevComponents.DotNetBar
             {
                 Header.Items.Clear();
                 SubItemsCollection.Fill(Header.Items, HostItems);
+                AddHeaderButtons();
                 foreach (var t in TabItems)
                 {
                     t.ToolItem.Click -= TabClicked; t.ToolItem.Click += TabClicked;
@@ -342,7 +372,15 @@ namespace DevComponents.DotNetBar
         public BaseItem SelectedTab { get { return SelectedItem; } set { SelectedItem = value; } }
         public int SelectedTabIndex { get { return SelectedItem == null ? -1 : tabs.IndexOf(SelectedItem); } set { if (value >= 0 && value < tabs.Count) SelectedItem = tabs[value]; } }
         public bool AutoSelectAttachedControl { get; set; }
-        public bool TabCloseButtonHot { get; set; }
+        public Image TabCloseButtonHot { get; set; }
+        /// <summary>With CloseButtonOnTabsVisible, a close button at the end of the strip closes the selected tab.</summary>
+        protected override void AddHeaderButtons()
+        {
+            if (!CloseButtonOnTabsVisible) return;
+            var close = new ToolStripButton("\u00D7") { Alignment = ToolStripItemAlignment.Right, ToolTipText = "Close" };
+            close.Click += (s, e) => { if (SelectedTab != null) CloseTab(SelectedTab); };
+            Header.Items.Add(close);
+        }
         public SuperTabControlBox ControlBox { get; } = new SuperTabControlBox();
         public event EventHandler<SuperTabStripSelectedTabChangedEventArgs> SelectedTabChanged;
         public event EventHandler<ItemRemovedEventArgs> ItemRemoved;
@@ -504,6 +542,20 @@ namespace DevComponents.DotNetBar
         public bool PaddingLeft { get; set; }
     }
 
+
+    /// <summary>Keeps the bars of a form or user control.</summary>
+    public class DotNetBarManager : Component
+    {
+        public DotNetBarManager() { }
+        public DotNetBarManager(IContainer container) { container?.Add(this); }
+        public List<Bar> Bars { get; } = new List<Bar>();
+    }
+
+    /// <summary>A docking area: a panel that its bars dock into.</summary>
+    public class DockSite : Panel
+    {
+        public void RecalcLayout() { PerformLayout(); }
+    }
 
     public class NavigationPanePanel : PanelEx
     {
