@@ -169,6 +169,7 @@ Public Module CommonModuleAC
             Case 6 : Return "System.Single"
             Case 7 : Return "System.Double"
             Case 8 : Return "System.DateTime"
+            Case 18 : Return "System.UInt16"
             Case Else : Return "System.String"
         End Select
     End Function

@@ -47,6 +47,15 @@ Public Module EvneZa
         <VBFixedString(256), System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=256)> Public ECTObjectGUID() As Char
         Dim StartTick As Long
         Dim Index As Integer
+        ''' <summary>The device name under the name the senders give it: the same field as FullDeviceName.</summary>
+        Public Property FullDeviceNameWithMultiIDAndElf As Char()
+            Get
+                Return FullDeviceName
+            End Get
+            Set(value As Char())
+                FullDeviceName = value
+            End Set
+        End Property
         ''' <summary>
         ''' Packs the fields into StructureSize bytes. Each text field is cut or padded to exactly
         ''' 256 characters. Windows-1252 is single-byte, so 256 characters always become 256 bytes

@@ -37,7 +37,9 @@ Public Class frmCustomInputBox
     ''' frmCustomInputBox_var must be filled before this call. Each call adds more rows and labels,
     ''' so it runs once per form. With no DataSet, translation is skipped.
     ''' </summary>
-    Public Sub caricoValori(ByVal applicationmenu As DataSet, ByVal Linguasel As String)
+    Public Sub caricoValori(ByVal applicationmenu As DataSet, ByVal Linguasel As String, Optional ByVal multiplier As Single = 1)
+        ' The screen multiplier enlarges the font, and with it the rows and labels built below.
+        If multiplier <> 1 Then Me.Font = New Font(Me.Font.FontFamily, Me.Font.Size * multiplier)
         'Carica il testo nella form personalizzata
         'Imposto la lingua della videata
         If Not applicationmenu Is Nothing Then EvneZa.Carico_lingua_form(applicationmenu, Linguasel, Me, Me.Name, False)
