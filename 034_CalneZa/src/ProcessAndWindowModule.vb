@@ -41,11 +41,16 @@ Public Module ProcessAndWindowModule
         p = New Process
         arrayProc = Process.GetProcesses()
         For Each p In arrayProc
-            If p.ProcessName.ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
+            ' Mono reads a process name only when asked, and throws for a process that has ended
+            ' since the list was taken: that process is passed over.
+            Try
+                If p.ProcessName.ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
 
-                Return True
+                    Return True
 
-            End If
+                End If
+            Catch ex As InvalidOperationException
+            End Try
         Next
         Return False
     End Function
@@ -60,11 +65,14 @@ Public Module ProcessAndWindowModule
         p = New Process
         arrayProc = Process.GetProcesses()
         For Each p In arrayProc
-            If p.ProcessName.ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
+            Try
+                If p.ProcessName.ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
 
-                Return FilteredFindWindow(lpClassName, lpWindowName, TrueFindWindow)
+                    Return FilteredFindWindow(lpClassName, lpWindowName, TrueFindWindow)
 
-            End If
+                End If
+            Catch ex As InvalidOperationException
+            End Try
         Next
         Return IntPtr.Zero
     End Function

@@ -182,7 +182,7 @@ Partial Class frmCustomInputBox
 		Me.Controls.Add(Me.MainLayout)
 		Me.Cursor = System.Windows.Forms.Cursors.Default
 		Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
-		Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+		If GetType(frmCustomInputBox).Assembly.GetManifestResourceInfo(resources.BaseName & ".resources") IsNot Nothing Then Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
 		Me.KeyPreview = True
 		Me.Location = New System.Drawing.Point(3, 22)
 		Me.MaximizeBox = False
