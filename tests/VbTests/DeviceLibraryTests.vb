@@ -39,6 +39,13 @@ Public Class DeviceLibraryTests
         ds.Tables("Version").Rows.Add(4, 12, 0, 0)
         ds.Tables.Add("CommunicationLineSettings").Columns.AddRange({New DataColumn("Line"), New DataColumn("BitRate", GetType(Integer))})
         ds.Tables("CommunicationLineSettings").Rows.Add("CAN", 500)
+        ' Calibration CAL1 keeps its name field at bytes 0-1 and a checksum (kind 1) at bytes 2-3.
+        ds.Tables.Add("Microchip").Columns.Add("MC_LSBMSB", GetType(Boolean))
+        ds.Tables("Microchip").Rows.Add(True)
+        ds.Tables.Add("CalibrationValues").Columns.AddRange({New DataColumn("CalibrationTypeID"), New DataColumn("Type", GetType(Integer)), New DataColumn("OffsetByte", GetType(Integer)),
+                                                              New DataColumn("NByte", GetType(Integer)), New DataColumn("SubType", GetType(Integer))})
+        ds.Tables("CalibrationValues").Rows.Add("CAL1", 50, 0, 2, 0)
+        ds.Tables("CalibrationValues").Rows.Add("CAL1", 10, 2, 2, 1)
         Dim file As String = Path.Combine(_data, "DEVICE", name & ".DEV", name & ".XML")
         ds.WriteXml(file, XmlWriteMode.WriteSchema)
         Return file
@@ -106,6 +113,68 @@ Public Class DeviceLibraryTests
         Dim s19File As String = Path.Combine(_data, "MAP.S19")
         Assert.True(CalibrationModule.SalvaBuffer(&H1000UL, s19File, buffer, 2, False, "", "MAP", msg), msg)
         Assert.StartsWith("S1", File.ReadAllLines(s19File).First(Function(l) l.StartsWith("S1")))
+    End Sub
+
+    <Fact>
+    Public Sub CalibrationImageGetsItsNameFieldAndChecksumFixed()
+        Dim file As String = DeviceFile("ABC")
+        Dim calFile As String = Path.Combine(_data, "CAL.BIN"), image As String = Path.Combine(_data, "CAL.IMG")
+        IO.File.WriteAllBytes(calFile, {&H41, 1, &H99, &H99, &H33, &H44})
+        Using list As New EvmeLor()
+            list.LoadDeviceList(Nothing, Nothing, EvmeLor.AlterDeviceEnum.CanAlterDevice, "TEST", False, False, False)
+            Dim ds As DataSet = Nothing, locked, encrypted As Boolean
+            list.MyReadXML_general(Nothing, EvmeLor.AlterDeviceEnum.CanAlterDevice, ds, file, locked, encrypted)
+            Dim cal As New Calibration(0, New SyneBex("127.0.0.1", False), False, list, Nothing, EvmeLor.AlterDeviceEnum.CanAlterDevice, New List(Of String))
+            Assert.True(cal.CreaFileBinarioCheContieneIDatiDellaCalibrazione(True, Nothing, False, file, ds, False, 0, calFile, "CAL1", image, Calibration.KeyFieldEnum.FactoryName))
+            ' The control byte of the name becomes a space; the checksum is the XOR of the words
+            ' around it: &H2041 Xor &H4433 = &H6472, low byte first.
+            Assert.Equal(New Byte() {&H41, &H20, &H72, &H64, &H33, &H44}, IO.File.ReadAllBytes(image))
+
+            ' A checksum kind the library does not know is refused.
+            ds.Tables("CalibrationValues").Rows(1)("SubType") = 9
+            IO.File.Delete(image)
+            Assert.False(cal.CreaFileBinarioCheContieneIDatiDellaCalibrazione(True, Nothing, False, file, ds, False, 0, calFile, "CAL1", image, Calibration.KeyFieldEnum.FactoryName))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DescriptorLimitsAreComputedFromTheBlockTheyShare()
+        ' Two limit pairs of calibration CAL1, each pair sharing one block of two words: 13 and 23
+        ' (word pair, one-word minimum) at bytes 0-3, 14 and 24 (span plus a minimum made
+        ' negative by XD1 0, in tenths by XD2 1) at bytes 4-7.
+        Dim ds As New DataSet("ABC")
+        ds.Tables.Add("Microchip").Columns.Add("MC_LSBMSB", GetType(Boolean))
+        ds.Tables("Microchip").Rows.Add(True)
+        ds.Tables.Add("TabCan")
+        ds.Tables.Add("Groups")
+        For Each name As String In {"CalibrationValues", "CalibrationCurves", "CalibrationMaps", "CalibrationCuboids"}
+            ds.Tables.Add(name).Columns.Add("CalibrationTypeID")
+        Next
+        Dim limits As DataTable = ds.Tables.Add("CalibrationLimits")
+        For Each column As String In {"CalibrationTypeID", "FactoryName", "Unit", "Format", "GroupID"}
+            limits.Columns.Add(column)
+        Next
+        For Each column As String In {"Type", "OffsetByte", "NByte", "MinEdit", "MaxEdit", "XD1", "XD2"}
+            limits.Columns.Add(column, GetType(Integer))
+        Next
+        limits.Rows.Add("CAL1", "MX", "", "0", "", 13, 0, 2, 0, 0, 0, 0)
+        limits.Rows.Add("CAL1", "MN", "", "0", "", 23, 2, 2, 0, 0, 0, 0)
+        limits.Rows.Add("CAL1", "HI", "", "0", "", 14, 4, 2, 0, 0, 0, 1)
+        limits.Rows.Add("CAL1", "LO", "", "0", "", 24, 6, 2, 0, 0, 0, 1)
+
+        Dim ecu As New SyneBex("127.0.0.1", False)
+        ecu.DevIDVAR.Add("ABC", New DeviceMapClass With {.LSBMSB = True})
+        Using list As New EvmeLor()
+            Dim cal As New Calibration(0, ecu, False, list, Nothing, EvmeLor.AlterDeviceEnum.CanAlterDevice, New List(Of String))
+            cal.BasicCalibrationInfo.Devicename = "ABC"
+            cal.BasicCalibrationInfo.num_bytes_tabella = 8
+            cal.Tabella_array_0based = {2, 0, 10, 0, 244, 1, 100, 0}
+            Assert.True(cal.Leggi_descrittore_dtb(False, True, Nothing, "ALL", ds, "CAL1", 0, True))
+            Assert.Equal(2 * 256 + 10, cal.limiticalcolati(13))
+            Assert.Equal(10, cal.limiticalcolati(23))
+            Assert.Equal((500 - 100) / 10, cal.limiticalcolati(14))
+            Assert.Equal(-100 / 10, cal.limiticalcolati(24))
+        End Using
     End Sub
 
     <Fact>
