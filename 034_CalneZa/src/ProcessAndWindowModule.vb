@@ -32,18 +32,6 @@ Public Module ProcessAndWindowModule
     End Function
 
     ''' <summary>
-    ''' The name of a listed process, or "" once it has ended: a process can end between the listing
-    ''' and the read, and its name then cannot be read.
-    ''' </summary>
-    Private Function RunningProcessName(ByVal p As Process) As String
-        Try
-            Return p.ProcessName
-        Catch ex As InvalidOperationException
-            Return ""
-        End Try
-    End Function
-
-    ''' <summary>
     ''' Matches when a running process name starts with the mapped name, ignoring case, so longer
     ''' names with the same prefix also match.
     ''' </summary>
@@ -53,11 +41,16 @@ Public Module ProcessAndWindowModule
         p = New Process
         arrayProc = Process.GetProcesses()
         For Each p In arrayProc
-            If RunningProcessName(p).ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
+            ' Mono reads a process name only when asked, and throws for a process that has ended
+            ' since the list was taken: that process is passed over.
+            Try
+                If p.ProcessName.ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
 
-                Return True
+                    Return True
 
-            End If
+                End If
+            Catch ex As InvalidOperationException
+            End Try
         Next
         Return False
     End Function
@@ -72,11 +65,14 @@ Public Module ProcessAndWindowModule
         p = New Process
         arrayProc = Process.GetProcesses()
         For Each p In arrayProc
-            If RunningProcessName(p).ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
+            Try
+                If p.ProcessName.ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
 
-                Return FilteredFindWindow(lpClassName, lpWindowName, TrueFindWindow)
+                    Return FilteredFindWindow(lpClassName, lpWindowName, TrueFindWindow)
 
-            End If
+                End If
+            Catch ex As InvalidOperationException
+            End Try
         Next
         Return IntPtr.Zero
     End Function
@@ -91,7 +87,7 @@ Public Module ProcessAndWindowModule
         p = New Process
         arrayProc = Process.GetProcesses()
         For Each p In arrayProc
-            If RunningProcessName(p).ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
+            If p.ProcessName.ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
                 Return_List.Add(FilteredFindWindow(lpClassName, lpWindowName, TrueFindWindow))
             End If
         Next
@@ -136,7 +132,7 @@ Public Module ProcessAndWindowModule
         p = New Process
         arrayProc = Process.GetProcesses()
         For Each pp In arrayProc
-            If RunningProcessName(pp).ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
+            If pp.ProcessName.ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
 
                 pp.Kill()
                 Exit Sub
@@ -153,7 +149,7 @@ Public Module ProcessAndWindowModule
         For Each pp In arrayProc
             ' ProcessName is not upper-cased here, so a caller passing lower-case letters matches
             ' nothing.
-            If RunningProcessName(pp).ToUpper.StartsWith(ProcessName) Then
+            If pp.ProcessName.ToUpper.StartsWith(ProcessName) Then
 
                 pp.Kill()
                 Exit Sub
@@ -170,7 +166,7 @@ Public Module ProcessAndWindowModule
         arrayProc = Process.GetProcesses()
         For Each pp In arrayProc
             ' ProcessName must be upper case. Only the first match is examined.
-            If RunningProcessName(pp).ToUpper.StartsWith(ProcessName) Then
+            If pp.ProcessName.ToUpper.StartsWith(ProcessName) Then
 
                 Try
                     ' If the module list cannot be read, ApplicationPath stays empty and
