@@ -43,6 +43,7 @@ Public Class MainMenuStart
         ToolLauncher.EnableAllTools()
         ToolLauncher.LoadLanguageSetting()
         ProfileModule.InitializeCurrentUser()
+        MainMenuStartup.MainDirTempFile = UCase(EvneZa.GET_Directory_Data_ECT("") & "\maindir.tmp")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -112,6 +113,11 @@ Public Class MainMenuTests
         profiles.RenameProfileFolder(profiles, profiles.ListaNomi)
         Assert.False(Directory.Exists(ProfileDir("TESTB")))
         Assert.True(File.Exists(Path.Combine(ProfileDir("TESTC"), "TESTC.PDBX")))
+
+        ' Exported to a .XIP archive, its files relative to the data folder.
+        Dim archive As String = Path.Combine(start.DataDir, "TESTC.XIP")
+        MainMenuStartup.OpenProfileCompression("TESTC", archive, True)
+        Assert.Contains("USER/TESTC.USR/TESTC.PDBX", Compression.ZipFile.OpenRead(archive).Entries.Select(Function(e) e.FullName.ToUpper))
 
         profiles.ListaNomi.Text = "TESTC"
         MainMenuStart.AnswerNextDialog("Yes")
