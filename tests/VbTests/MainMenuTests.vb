@@ -165,6 +165,10 @@ Public Class MainMenuTests
         Dim server As IRemoteDeviceManagementInterface = DirectCast(Activator.GetObject(GetType(IRemoteDeviceManagementInterface), "ipc://EFIECTIPCPort/EFIECTXMLServer"), IRemoteDeviceManagementInterface)
         Assert.Equal(New RemoteDeviceManagementTypeLib.RemoteDeviceManagementTypeLibClass().Version(), server.Version())
         Assert.Equal(server.Version(), MainMenuStartup.RemoteDeviceManager.Version())
+        ' The chart-value client reaches the same server.
+        Dim chart As RemotableChartValueGetSetInterface.IRemotableChartValueGetSetInterface = Nothing
+        Assert.True(New RemotableChartValueGetSetStartStop.RemotableChartValueGetSetStartStopClass().InitRemoting(chart))
+        Assert.Equal(server.Version(), chart.Version())
     End Sub
 
     <Fact>
