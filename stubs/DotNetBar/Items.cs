@@ -85,7 +85,7 @@ namespace DevComponents.DotNetBar
         public bool GlobalItem { get; set; }
         public bool Stretch { get; set; }
         public bool CanCustomize { get; set; } = true;
-        public bool Displayed { get { return ToolItem != null && ToolItem.Visible; } }
+        public bool Displayed { get { return ToolItem != null && ToolItem.Visible; } set { if (!value) (ToolItem as ToolStripDropDownItem)?.HideDropDown(); } }
         public virtual bool Expanded { get; set; }
         public eItemAlignment ItemAlignment { get; set; }
         public eDotNetBarStyle Style { get; set; }
@@ -134,6 +134,10 @@ namespace DevComponents.DotNetBar
         public eButtonColor ColorTable { get; set; }
         public void PerformClick() { RaiseClick(); }
         public void Expand() { Menu.ShowDropDown(); }
+        /// <summary>Shows the sub items as a context menu at the given screen point.</summary>
+        public void PopupMenu(Point location) { Menu.DropDown.Show(location); }
+        /// <summary>The glow that draws the eye to the button is not shown.</summary>
+        public void Pulse(int count) { }
         protected override void OnClick(EventArgs e)
         {
             if (AutoCheckOnClick) Checked = string.IsNullOrEmpty(OptionGroup) ? !Checked : true;
@@ -177,7 +181,7 @@ namespace DevComponents.DotNetBar
         public bool Checked { get { return isChecked; } set { isChecked = value; foreach (var i in items) i.Checked = value; } }
         public event EventHandler Executed;
         internal void Attach(ButtonItem item) { if (!items.Contains(item)) items.Add(item); item.Enabled = enabled; }
-        internal void Execute(object source) { if (enabled) Executed?.Invoke(source, EventArgs.Empty); }
+        public void Execute(object source) { if (enabled) Executed?.Invoke(source, EventArgs.Empty); }
         public void Execute() { Execute(this); }
     }
 
