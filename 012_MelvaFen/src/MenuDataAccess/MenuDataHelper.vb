@@ -75,23 +75,23 @@ Module MenuDataHelper
     End Sub
 
     Public Function GetMainMenuItem(ByVal menuKey As String) As String
-        Return CalneZa.EvneZa.GetMenuItem(MainMenuData, "MainMenuForm", AppState.LanguageCode, menuKey, "", Nothing, False)
+        Return CalneZa.EvneZa.GetMenuItem(MainMenuData, "MainMenuForm", Ect.Startup.SessionState.LanguageCode, menuKey, "", Nothing, False)
     End Function
 
     Public Function GetCommandMenuItem(ByVal itemKey As String, ByVal subKey As String) As String
-        Return CalneZa.EvneZa.GetMenuItem(MainMenuData, "CmdOpenFile", AppState.LanguageCode, itemKey, subKey, Nothing, False)
+        Return CalneZa.EvneZa.GetMenuItem(MainMenuData, "CmdOpenFile", Ect.Startup.SessionState.LanguageCode, itemKey, subKey, Nothing, False)
     End Function
 
-    Public Function GetFormMenuItem(ByVal formName As String, ByVal itemKey As String) As String
-        Return CalneZa.EvneZa.GetMenuItem(MainMenuData, formName, AppState.LanguageCode, itemKey, "", Nothing, False)
+    Public Function Traduci(ByVal formName As String, ByVal itemKey As String) As String
+        Return CalneZa.EvneZa.GetMenuItem(MainMenuData, formName, Ect.Startup.SessionState.LanguageCode, itemKey, "", Nothing, False)
     End Function
 
-    Public Function GetToolTipParts(ByVal toolName As String) As String()
+    Public Function RichiediStringa(ByVal toolName As String) As String()
         ' Three slots so callers can always index 0 to 2; a tip that is not found leaves all three
         ' Nothing.
         Dim parts(2) As String
         Dim found As Boolean = False
-        Dim toolTipText As String = CalneZa.EvneZa.GetMenuItem(MainMenuData, "ToolTip", AppState.LanguageCode, Trim(UCase(toolName)), "", Nothing, found)
+        Dim toolTipText As String = CalneZa.EvneZa.GetMenuItem(MainMenuData, "ToolTip", Ect.Startup.SessionState.LanguageCode, Trim(UCase(toolName)), "", Nothing, found)
         If found Then
             parts = Split(toolTipText, "@.@")
         End If

@@ -86,9 +86,9 @@ Module SessionState
 
         ' The data sets must exist before CaricaFileMenu receives them.
         CreateDataSets()
-        CalneZa.EvneZa.CaricaFileMenu("MelvaFen", DataSetHolder.DataSetMelvaFen)
+        CalneZa.EvneZa.CaricaFileMenu("MelvaFen", DataSetHolder.MainMenuData)
 
-        CalneZa.EvneZa.CaricaFileMenu("MelsaVik", DataSetHolder.DataSetMelsaVik)
+        CalneZa.EvneZa.CaricaFileMenu("MelsaVik", DataSetHolder.CommonMenuData)
 
         ResolveUserName()
         LoadDefaultLanguage()
@@ -103,13 +103,13 @@ Module SessionState
 
     End Sub
     Sub CreateDataSets()
-        DataSetHolder.DataSetMelvaFen = New DataSet
-        DataSetHolder.DataSetMelsaVik = New DataSet
+        DataSetHolder.MainMenuData = New DataSet
+        DataSetHolder.CommonMenuData = New DataSet
 
     End Sub
     Sub DisposeDataSets()
-        DataSetHolder.DataSetMelvaFen.Dispose()
-        DataSetHolder.DataSetMelsaVik.Dispose()
+        DataSetHolder.MainMenuData.Dispose()
+        DataSetHolder.CommonMenuData.Dispose()
 
     End Sub
 End Module
