@@ -135,7 +135,13 @@ namespace DevComponents.DotNetBar
         public void PerformClick() { RaiseClick(); }
         public void Expand() { Menu.ShowDropDown(); }
         /// <summary>Shows the sub items as a context menu at the given screen point.</summary>
-        public void PopupMenu(Point location) { Menu.DropDown.Show(location); }
+        public void PopupMenu(Point location)
+        {
+            var strip = new ContextMenuStrip();
+            SubItemsCollection.Fill(strip.Items, SubItems);
+            strip.Closed += (s, e) => { OnSubItemsChanged(); strip.BeginInvoke((MethodInvoker)strip.Dispose); };
+            strip.Show(location);
+        }
         /// <summary>The glow that draws the eye to the button is not shown.</summary>
         public void Pulse(int count) { }
         protected override void OnClick(EventArgs e)
