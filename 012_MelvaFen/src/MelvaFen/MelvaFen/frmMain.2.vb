@@ -327,7 +327,7 @@ Partial Public Class frmMain
         ribbonTabItem1.Text = DataSetHolder.Traduci("Interface", "ribbonTabItem1")
         buttonNew.Text = DataSetHolder.Traduci("Interface", "buttonNew")
         buttonOpen.Text = DataSetHolder.Traduci("Interface", "buttonOpen")
-        buttonSaveAs.Text = DataSetHolder.Traduci("Interface", "buttonSave")
+        buttonSaveAs.Text = DataSetHolder.Traduci("Interface", "buttonSaveAs")
         buttonSave.Text = DataSetHolder.Traduci("Interface", "buttonSave")
         buttonUndo.Text = DataSetHolder.Traduci("Interface", "buttonUndo")
         buttonRedo.Text = DataSetHolder.Traduci("Interface", "buttonRedo")

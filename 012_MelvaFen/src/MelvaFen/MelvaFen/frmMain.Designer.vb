@@ -67,7 +67,7 @@ Partial Class frmMain
         Me.ribbonControl1.Items.AddRange(New DevComponents.DotNetBar.BaseItem() {Me.pulseButton, Me.buttonUndo, Me.buttonRedo, Me.ribbonTabItem1})
         Me.ribbonControl1.Location = New System.Drawing.Point(0, 0)
         Me.ribbonControl1.Name = "ribbonControl1"
-        Me.ribbonControl1.Size = New System.Drawing.Size(784, 86)
+        Me.ribbonControl1.Size = New System.Drawing.Size(1100, 58)
         Me.ribbonControl1.TabIndex = 0
         '
         'ribbonPanel1
@@ -83,21 +83,21 @@ Partial Class frmMain
         Me.ribbonBar1.Dock = System.Windows.Forms.DockStyle.Left
         Me.ribbonBar1.Items.AddRange(New DevComponents.DotNetBar.BaseItem() {Me.buttonPaste, Me.buttonCut, Me.buttonCopy})
         Me.ribbonBar1.Name = "ribbonBar1"
-        Me.ribbonBar1.Size = New System.Drawing.Size(150, 30)
+        Me.ribbonBar1.Size = New System.Drawing.Size(210, 30)
         '
         'ribbonBar3
         '
         Me.ribbonBar3.Dock = System.Windows.Forms.DockStyle.Left
         Me.ribbonBar3.Items.AddRange(New DevComponents.DotNetBar.BaseItem() {Me.comboFont, Me.comboFontSize, Me.buttonFontBold, Me.buttonFontItalic, Me.buttonFontUnderline, Me.buttonFontStrike, Me.buttonTextForeColor, Me.buttonTextBackColor})
         Me.ribbonBar3.Name = "ribbonBar3"
-        Me.ribbonBar3.Size = New System.Drawing.Size(330, 30)
+        Me.ribbonBar3.Size = New System.Drawing.Size(560, 30)
         '
         'ribbonBar2
         '
         Me.ribbonBar2.Dock = System.Windows.Forms.DockStyle.Left
         Me.ribbonBar2.Items.AddRange(New DevComponents.DotNetBar.BaseItem() {Me.buttonAlignLeft1, Me.buttonAlignCenter, Me.buttonAlignRight, Me.buttonBulletedList})
         Me.ribbonBar2.Name = "ribbonBar2"
-        Me.ribbonBar2.Size = New System.Drawing.Size(200, 30)
+        Me.ribbonBar2.Size = New System.Drawing.Size(240, 30)
         '
         'ribbonBar4
         '
@@ -281,10 +281,11 @@ Partial Class frmMain
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
-        Me.ClientSize = New System.Drawing.Size(784, 562)
+        Me.ClientSize = New System.Drawing.Size(1100, 600)
         Me.Controls.Add(Me.ribbonControl1)
         Me.IsMdiContainer = True
         Me.Name = "frmMain"
+        Me.Text = "MelvaFen"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         AddHandler Me.Load, AddressOf Me.OnFormLoad
         AddHandler Me.FormClosed, AddressOf Me.OnFormClosed
