@@ -84,9 +84,9 @@ Partial Public Class frmDocument
         Dim testo As String = CStr(CType(sender, ButtonItem).CommandParameter)
         If String.IsNullOrEmpty(testo) Then Return
         Dim inizio As Integer = richTextBox1.SelectionStart + richTextBox1.SelectionLength
-        If richTextBox1.Find(testo, Math.Min(inizio, richTextBox1.TextLength), RichTextBoxFinds.None) < 0 Then
-            richTextBox1.Find(testo, 0, RichTextBoxFinds.None)
-        End If
+        Dim trovato As Integer = richTextBox1.Find(testo, Math.Min(inizio, richTextBox1.TextLength), RichTextBoxFinds.None)
+        If trovato < 0 Then trovato = richTextBox1.Find(testo, 0, RichTextBoxFinds.None)
+        If trovato >= 0 Then richTextBox1.Select(trovato, testo.Length)
         richTextBox1.Focus()
     End Sub
 
