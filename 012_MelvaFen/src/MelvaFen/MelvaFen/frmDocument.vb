@@ -56,20 +56,6 @@ Partial Public Class frmDocument
         UpdateSelectionCommandsState()
     End Sub
 
-    ''' <summary>
-    ''' A changed note is offered for saving before it closes (also when frmMain closes): the
-    ''' program that started the editor reads the file back once it has ended.
-    ''' </summary>
-    Private Sub OnFormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
-        If Not DocumentChanged OrElse TypeOf Me.MdiParent IsNot frmMain Then Return
-        Select Case MsgBox(DataSetHolder.Traduci("Interface", "SaveChanges"), MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Question, Me.MdiParent.Text)
-            Case MsgBoxResult.Yes
-                CType(Me.MdiParent, frmMain).SaveDocument(Me)
-            Case MsgBoxResult.Cancel
-                e.Cancel = True
-        End Select
-    End Sub
-
     Private Sub OnTextMouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles richTextBox1.MouseUp
         If e.Button = MouseButtons.Right AndAlso TypeOf Me.MdiParent Is frmMain Then
             CType(Me.MdiParent, frmMain).EditContextMenu()
