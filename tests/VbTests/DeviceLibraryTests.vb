@@ -16,11 +16,11 @@ Public Class DeviceLibraryTests
 
     Public Sub New()
         Directory.CreateDirectory(Path.Combine(_data, "DEVICE", "ABC.DEV"))
-        ' A user's folder, and the template that a new profile starts from (shipped in Templates\).
+        ' A user's folder, and the template that a new profile starts from (shipped in the data folder's Templates\).
         Directory.CreateDirectory(Path.Combine(_data, "User", "OP1.USR"))
         Directory.CreateDirectory(Path.Combine(_data, "Templates"))
         Dim root As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..")
-        File.Copy(Path.Combine(root, "Templates", "Template.XDBX"), Path.Combine(_data, "Templates", "Template.XDBX"))
+        File.Copy(Path.Combine(root, "011_DeviceAssignment", "data", "Templates", "Template.XDBX"), Path.Combine(_data, "Templates", "Template.XDBX"))
         RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", _data)
     End Sub
 
