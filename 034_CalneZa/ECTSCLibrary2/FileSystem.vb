@@ -114,8 +114,15 @@ Public NotInheritable Class DllModules
 
     Public Shared Function CollectModules(ByVal process As Process) As List(Of [Module])
         Dim result As New List(Of [Module])
+        ' Mono gives the program's own file as every module's FileName; where the process's memory
+        ' map can be read (Linux), the file each module was loaded from is taken from it.
+        Dim mapFile As String = "/proc/" & process.Id & "/maps"
+        Dim maps() As String = If(File.Exists(mapFile), File.ReadAllLines(mapFile), New String() {})
         For Each loaded As ProcessModule In process.Modules
-            result.Add(New [Module](loaded.ModuleName, Path.GetDirectoryName(loaded.FileName)))
+            Dim fileName As String = loaded.FileName
+            Dim mapped As String = Array.Find(maps, Function(line) line.EndsWith("/" & loaded.ModuleName))
+            If mapped IsNot Nothing Then fileName = mapped.Substring(mapped.IndexOf("/"c))
+            result.Add(New [Module](loaded.ModuleName, Path.GetDirectoryName(fileName)))
         Next
         Return result
     End Function

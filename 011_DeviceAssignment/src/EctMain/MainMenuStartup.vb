@@ -782,8 +782,13 @@ Module MainMenuStartup
         End Try
         noArgs = New String() {}
         FormAndControlModule.Gestione_MsgBox(My.Forms.MainMenuForm, My.Application.Info.Title, LanguageHelper.MainMenuData, LanguageHelper.CommonMenuData, ProductName, MsgBoxStyle.OkOnly, 7, noArgs)
-        ' Opens the output folder in the shell so the user can pick up the files.
-        Process.Start(FileModule.GetTemporaryDirectory() & "\EFI")
+        ' Opens the output folder in the shell so the user can pick up the files. Mono's shell
+        ' opens no folder (it raises instead); the files are written all the same.
+        Try
+            Process.Start(FileModule.GetTemporaryDirectory() & "\EFI")
+        Catch ex As System.ComponentModel.Win32Exception
+            CommonModuleAC.SuperDebugPrint(ex.Message)
+        End Try
     End Sub
 
     ''' <summary>
