@@ -2,8 +2,8 @@
  * ECUCommServer FileName). A plain stand-in that just runs, holding a window titled with the
  * server's WinName ("ECServer TCP/IP", as the installer stand-in writes it) where a display is
  * open, kept unmapped as the server sits out of sight: the server's work and the ECU itself live
- * in EcbClientDLL's shared image file (ecbclient.c). A native program, because the clients find the running server by its process
- * name, and Mono names every managed program after the runtime. */
+ * in EcbClientDLL's shared image file (ecbclient.c). A native program, because the clients find
+ * the running server by its process name, and Mono names every managed program after the runtime. */
 #include <dlfcn.h>
 #include <unistd.h>
 

@@ -180,4 +180,12 @@ Public Class MainMenuTests
         Assert.False(ToolLauncher.IsToolEnabled(3))
     End Sub
 
+    <Fact>
+    Public Sub TheLoadedServerLibraryIsFoundInItsFolder()
+        ' The diagnostics export's server start reads the version of EcbClientDLL where it was
+        ' loaded from: the stand-in carries none, so the server program is the one to start.
+        Assert.True(File.Exists(FileModule.Loaded_DLL_FullPath("ecbclientdll.dll")))
+        Assert.True(FileModule.OldEcbClientDll())
+    End Sub
+
 End Class
