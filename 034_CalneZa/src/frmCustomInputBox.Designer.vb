@@ -175,7 +175,6 @@ Partial Class frmCustomInputBox
 		'
 		Me.AutoScaleDimensions = New System.Drawing.SizeF(96.0!, 96.0!)
 		Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
-		Me.AutoSize = True
 		Me.BackColor = System.Drawing.SystemColors.Control
 		Me.ClientSize = New System.Drawing.Size(537, 304)
 		Me.ControlBox = False

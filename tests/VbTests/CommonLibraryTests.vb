@@ -138,3 +138,20 @@ Public Class CommonLibraryTests
     End Sub
 
 End Class
+
+' The suite's input box. It runs in the collection that runs alone: under Mono, fonts built on two
+' test threads at once can crash the test host (fontconfig asserts).
+<Collection("MainMenu")>
+Public Class CommonLibraryWindowTests
+
+    <Fact>
+    Public Sub InputBoxKeepsItsTextBoxAndButtonsInsideTheWindow()
+        Using box As New frmCustomInputBox
+            box.frmCustomInputBox_var.Prompt = "Nome" & vbCrLf & "del profilo"
+            box.caricoValori(Nothing, "")
+            ' The buttons' row, below the text box in the table that fills the form, ends inside it.
+            Assert.InRange(box._comandi_0.Parent.Bottom, 0, box.ClientSize.Height)
+        End Using
+    End Sub
+
+End Class
