@@ -1,16 +1,30 @@
-' Client of the IPC server ipc://EFIECTIPCPort/EFIECTXMLServer, after its twin GallaNor.RemotableCOMMStartStopClass.
+' Clients of the IPC server ipc://EFIECTIPCPort/EFIECTXMLServer, after their twin GallaNor.RemotableCOMMStartStopClass.
 Namespace Global.RemoteDeviceManagementStartStop
+''' <summary>The device-database client.</summary>
 Public Class RemoteDeviceManagementStartStopClass
+    Inherits IpcServerClientStartStop(Of RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface)
+
+    Public Sub New()
+        MyBase.New("EFIECTXMLClient")
+    End Sub
+End Class
+
+''' <summary>
+''' Connects once to the server under the interface TInterface and hands the same remote object
+''' back on later calls. The client channel's name tells the clients of one process apart.
+''' </summary>
+Public MustInherit Class IpcServerClientStartStop(Of TInterface As Class)
     Implements IDisposable
 
     Protected disposed As Boolean
-    Dim ServerRemotableInterface As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface
+    Dim ServerRemotableInterface As TInterface
+    Private ReadOnly channelName As String
     Dim m_chnl As System.Runtime.Remoting.Channels.Ipc.IpcChannel
     Dim ServerProv As System.Runtime.Remoting.Channels.BinaryServerFormatterSinkProvider
     Dim ClientProv As System.Runtime.Remoting.Channels.BinaryClientFormatterSinkProvider
     Private props As IDictionary
 
-    Function InitRemoting(ByRef PassedServerRemotableInterface As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface) As Boolean
+    Function InitRemoting(ByRef PassedServerRemotableInterface As TInterface) As Boolean
         ' When switching from one ECT to the other on an user interface
         ' usually you go first in a dead setup and then back into the other ECT
         ' We want to use always the same Remote Interface object in order not to complicate
@@ -29,7 +43,7 @@ Public Class RemoteDeviceManagementStartStopClass
             ClientProv = New System.Runtime.Remoting.Channels.BinaryClientFormatterSinkProvider
             ServerProv.TypeFilterLevel = System.Runtime.Serialization.Formatters.TypeFilterLevel.Full
             ' For IPC ports, text after ipc:// can be anything, unique
-            props("name") = "EFIECTXMLClient"
+            props("name") = channelName
             m_chnl = New System.Runtime.Remoting.Channels.Ipc.IpcChannel(props, ClientProv, ServerProv)
             Try
                 System.Runtime.Remoting.Channels.ChannelServices.RegisterChannel(m_chnl, False)
@@ -38,7 +52,7 @@ Public Class RemoteDeviceManagementStartStopClass
             End Try
             'This code shows how to add a CLIENT channel. Notice the name is different from the SERVER channel!
             Try
-                PassedServerRemotableInterface = DirectCast(Activator.GetObject(GetType(RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface), "ipc://EFIECTIPCPort/EFIECTXMLServer"), RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface)
+                PassedServerRemotableInterface = DirectCast(Activator.GetObject(GetType(TInterface), "ipc://EFIECTIPCPort/EFIECTXMLServer"), TInterface)
                 If Not PassedServerRemotableInterface Is Nothing Then ResultFlag = True
             Catch ex As Exception
                 PassedServerRemotableInterface = Nothing
@@ -85,9 +99,10 @@ Public Class RemoteDeviceManagementStartStopClass
         Me.disposed = True
     End Sub
 
-    Public Sub New()
+    Protected Sub New(channelName As String)
         disposed = False
         props = New Hashtable()
+        Me.channelName = channelName
     End Sub
 End Class
 End Namespace
