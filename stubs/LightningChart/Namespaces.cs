@@ -1,0 +1,20 @@
+// Stand-in for the LightningChart chart library: namespaces its callers import and that hold no type of their own here.
+namespace Arction.WinForms.Charting.Panning { internal static class NamespaceHolder { } }
+namespace Arction.WinForms.Charting.Series2D { internal static class NamespaceHolder { } }
+namespace Arction.WinForms.Charting.Views.ViewXY.Tools { internal static class NamespaceHolder { } }
+namespace Arction.WinForms.Charting.Views.ViewXYZ { internal static class NamespaceHolder { } }
+namespace Arction.WinForms.Charting.ToolStrip { internal static class NamespaceHolder { } }
+namespace Arction.WinForms.Charting.ViewsLayout { internal static class NamespaceHolder { } }
+namespace Arction.WinForms.Charting.Visuals { internal static class NamespaceHolder { } }
+namespace Arction.WinForms.Charting.LineSeries { internal static class NamespaceHolder { } }
+namespace Arction.WinForms.Charting.Markers { internal static class NamespaceHolder { } }
+namespace Arction.WinForms.Charting.FillPatterns { internal static class NamespaceHolder { } }
+namespace Arction.WinForms.Charting.LineStyles { internal static class NamespaceHolder { } }
+namespace Arction.WinForms.Charting.EventMarkers { internal static class NamespaceHolder { } }
+namespace Arction.WinForms.Charting.Titles { internal static class NamespaceHolder { } }
+namespace Arction.WinForms.Charting.Annotations { internal static class NamespaceHolder { } }
+namespace Arction.WinForms.Charting.SeriesXY { internal static class NamespaceHolder { } }
+namespace Arction.WinForms.Charting.Axes { internal static class NamespaceHolder { } }
+namespace Arction.WinForms.Charting.Views { internal static class NamespaceHolder { } }
+namespace Arction.WinForms.Charting.Views.ViewXY { internal static class NamespaceHolder { } }
+namespace Arction.WinForms.Charting { internal static class NamespaceHolder { } }
