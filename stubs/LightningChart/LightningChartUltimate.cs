@@ -183,9 +183,9 @@ namespace Arction.WinForms.Charting
             GraphicsState state = g.Save();
             g.SetClip(graph);
             foreach (Band b in ViewXY.Bands) DrawBand(g, b, graph);
-            foreach (AreaSeries s in ViewXY.AreaSeries) DrawSeries(g, s, graph);
-            foreach (PointLineSeries s in ViewXY.PointLineSeries) DrawSeries(g, s, graph);
-            foreach (FreeformPointLineSeries s in ViewXY.FreeformPointLineSeries) DrawSeries(g, s, graph);
+            foreach (AreaSeries s in ViewXY.AreaSeries) DrawSeries(g, s, graph, segments);
+            foreach (PointLineSeries s in ViewXY.PointLineSeries) DrawSeries(g, s, graph, segments);
+            foreach (FreeformPointLineSeries s in ViewXY.FreeformPointLineSeries) DrawSeries(g, s, graph, segments);
             foreach (ConstantLine c in ViewXY.ConstantLines) DrawConstantLine(g, c, graph);
             foreach (LineSeriesCursor c in ViewXY.LineSeriesCursors) DrawCursor(g, c, graph);
             g.Restore(state);
@@ -290,6 +290,7 @@ namespace Arction.WinForms.Charting
             float top = Math.Min(y.PixelStart, y.PixelEnd), bottom = Math.Max(y.PixelStart, y.PixelEnd);
             if (y.AxisColor.A > 0) using (Pen p = new Pen(y.AxisColor, 2)) g.DrawLine(p, x0, top, x0, bottom);
             double step = y.DivisionStep(YDivisions(y));
+            float labelsExtent = 0;
             using (Pen tick = new Pen(y.MajorDivTickStyle.Color))
             using (Brush b = new SolidBrush(y.LabelsColor))
                 foreach (double v in Ticks(y, YDivisions(y)))
@@ -299,6 +300,7 @@ namespace Arction.WinForms.Charting
                     if (!y.LabelsVisible) continue;
                     string s = y.FormatValue(v, step);
                     SizeF sz = g.MeasureString(s, y.LabelsFont);
+                    labelsExtent = Math.Max(labelsExtent, Math.Abs(y.LabelsAngle) == 90 ? sz.Height : sz.Width);
                     if (Math.Abs(y.LabelsAngle) == 90)
                     {
                         GraphicsState st = g.Save();
@@ -318,7 +320,7 @@ namespace Arction.WinForms.Charting
                 float cy = y.Title.VerticalAlign == YAxisTitleAlignmentVertical.Top ? top + sz.Width / 2
                     : y.Title.VerticalAlign == YAxisTitleAlignmentVertical.Bottom ? bottom - sz.Width / 2 : (top + bottom) / 2;
                 GraphicsState st = g.Save();
-                g.TranslateTransform(x0 + dir * (y.Title.DistanceToAxis + 2 + y.LabelsFont.Height + sz.Height), cy);
+                g.TranslateTransform(x0 + dir * (y.Title.DistanceToAxis + 8 + labelsExtent + (right ? 0 : sz.Height)), cy);
                 g.RotateTransform(-90);
                 g.DrawString(title, y.Title.Font, b, -sz.Width / 2, right ? -sz.Height : 0);
                 g.Restore(st);
@@ -380,12 +382,20 @@ namespace Arction.WinForms.Charting
             return lo;
         }
 
-        void DrawSeries(Graphics g, PointLineSeriesBase s, Rectangle graph)
+        void DrawSeries(Graphics g, PointLineSeriesBase s, Rectangle graph, RectangleF[] segments)
         {
             if (!s.Visible) return;
             AxisX x = XAxisOf(s.AssignXAxisIndex);
             AxisY y = YAxisOf(s.AssignYAxisIndex);
             if (x == null || y == null) return;
+            Region clip = g.Clip;
+            g.SetClip(RectangleF.Intersect(graph, segments[SegmentOf(y, segments.Length)]));
+            try { DrawSeriesIn(g, s, x, y, graph); }
+            finally { g.Clip = clip; }
+        }
+
+        void DrawSeriesIn(Graphics g, PointLineSeriesBase s, AxisX x, AxisY y, Rectangle graph)
+        {
             List<PointF> pts = SeriesPixels(s, x, y, graph, s is FreeformPointLineSeries);
             if (pts.Count == 0) return;
             List<List<PointF>> runs = new List<List<PointF>> { new List<PointF>() };
@@ -639,7 +649,7 @@ namespace Arction.WinForms.Charting
             {
                 case DragKind.Cursor:
                     LineSeriesCursor c = (LineSeriesCursor)dragItem;
-                    if (c.MoveByMouse) c.MoveTo(CursorValueAt(c, e.X));
+                    if (c.MoveByMouse) c.ValueAtXAxis = CursorValueAt(c, e.X);
                     break;
                 case DragKind.BandMove:
                 case DragKind.BandBegin:

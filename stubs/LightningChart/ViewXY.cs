@@ -77,18 +77,17 @@ namespace Arction.WinForms.Charting.Views.ViewXY
             if (owner != null) AssignXAxisIndex = Math.Max(0, owner.XAxes.IndexOf(axisX));
         }
 
+        /// <summary>The cursor's X; a new value, from code or from the mouse, is told to PositionChanged.</summary>
         public double ValueAtXAxis
         {
             get { return value; }
-            set { this.value = value; Changed(); }
-        }
-
-        /// <summary>Moves the cursor as the mouse drags it and tells PositionChanged.</summary>
-        internal void MoveTo(double newValue)
-        {
-            value = newValue;
-            PositionChanged?.Invoke(this, new PositionChangedEventArgs(newValue));
-            Changed();
+            set
+            {
+                if (this.value == value) return;
+                this.value = value;
+                PositionChanged?.Invoke(this, new PositionChangedEventArgs(value));
+                Changed();
+            }
         }
     }
 
