@@ -68,9 +68,7 @@ namespace Arction.WinForms.Charting.EventMarkers
         public TitleBase Label { get; } = new TitleBase();
         /// <summary>Pixels the symbol is moved from its place.</summary>
         public PointIntXY Offset;
-        public double YValue { get; set; }
         public int AssignXAxisIndex { get; set; }
-        public int AssignYAxisIndex { get; set; }
 
         public double XValue
         {

@@ -8,25 +8,26 @@ namespace Arction.WinForms.Charting
     // Number is 1: the scaling editor of 014 sets the type as CType(1, AxisValueType) for a plain number axis.
     public enum AxisValueType { DateTime, Number, Time, DateTimeGregorian }
     public enum MouseButtonAction { None, Zoom, Pan }
-    public enum RightToLeftZoomActionXY { None, ZoomOut, PopFromZoomStack }
+    public enum RightToLeftZoomActionXY { None, ZoomOut }
     public enum MouseWheelZooming { Off, Horizontal, Vertical, HorizontalAndVertical }
     public enum RectangleZoomDirection { Horizontal, Vertical, Both }
-    public enum GradientFill { Solid, Linear, Radial }
+    public enum GradientFill { Solid, Linear }
     public enum MouseOverHighlight { None, Color, Size }
-    public enum YAxisAutoPlacement { AllLeft, AllRight, Off }
+    public enum YAxisAutoPlacement { AllLeft }
     public enum XAxisAutoPlacement { Off, AllTop, AllBottom }
-    public enum YAxesLayout { Layered, Stacked, Segmented }
-    public enum XAxisScrollMode { None, Scrolling, Sweeping, Stepping }
+    public enum YAxesLayout { Layered, Segmented }
+    public enum XAxisScrollMode { None }
     public enum LineSeriesSolveStatus { InvalidData, OK, OutOfRange }
     public enum LineAntiAliasingType { None, Normal, QLAA }
     public enum LineAntialias { None, Normal }
     public enum TextShadowStyle { Off, Drop, DropShadow }
-    // 7 is the circle the scaling editor draws its points with (CType(7, Shape)).
+    // The parts name some values by number: 7 is the circle the scaling editor of 014 draws its points with, 2 puts
+    // the X axis at the bottom, AlignmentHorizontal 3 is Right, AlignmentVertical 2 Center, RectFillStyle 1 a coloured fill.
     public enum Shape { Rectangle, Triangle, Diamond, Cross, Star, Bitmap, CustomBitmap, Circle }
-    public enum CoordinateSystem { AxisValues, ScreenCoordinates, RelativeCoordinatesToTarget }
+    public enum CoordinateSystem { RelativeCoordinatesToTarget }
     public enum ChartEventMarkerVerticalPosition { Upper, AxisValue, Lower }
-    public enum AnnotationXYSizing { Automatic, Manual }
-    public enum AnnotationStyle { Rectangle, RoundedRectangle, Arrow }
+    public enum AnnotationXYSizing { Automatic }
+    public enum AnnotationStyle { Rectangle, RoundedRectangle }
     public enum YAxisTitleAlignmentVertical { Top, Center, Bottom }
     public enum AlignmentHorizontal { None, Left, Center, Right }
     public enum AlignmentVertical { None, Top, Center, Bottom }

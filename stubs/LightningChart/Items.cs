@@ -111,7 +111,7 @@ namespace Arction.WinForms.Charting
     {
         public Color Color { get; set; } = Color.Gray;
         public Color GradientColor { get; set; } = Color.Gray;
-        public GradientFill GradientFill { get; set; } = GradientFill.Solid;
+        public GradientFill GradientFill { get; set; } = GradientFill.Linear;
         public double GradientDirection { get; set; }
         public RectFillStyle Style { get; set; } = RectFillStyle.ColorOnly;
 

@@ -284,9 +284,7 @@ namespace Arction.WinForms.Charting
         void DrawYAxis(Graphics g, AxisY y, Rectangle graph)
         {
             if (!y.Visible) return;
-            bool right = ViewXY.AxisLayout.YAxisAutoPlacement == YAxisAutoPlacement.AllRight;
-            float x0 = right ? graph.Right - y.PositionOffset : graph.Left + y.PositionOffset;
-            int dir = right ? 1 : -1;
+            float x0 = graph.Left + y.PositionOffset;
             float top = Math.Min(y.PixelStart, y.PixelEnd), bottom = Math.Max(y.PixelStart, y.PixelEnd);
             if (y.AxisColor.A > 0) using (Pen p = new Pen(y.AxisColor, 2)) g.DrawLine(p, x0, top, x0, bottom);
             double step = y.DivisionStep(YDivisions(y));
@@ -296,7 +294,7 @@ namespace Arction.WinForms.Charting
                 foreach (double v in Ticks(y, YDivisions(y)))
                 {
                     float py = y.ValueToCoord(v);
-                    if (y.MajorDivTickStyle.Visible) g.DrawLine(tick, x0, py, x0 + dir * y.MajorDivTickStyle.Length, py);
+                    if (y.MajorDivTickStyle.Visible) g.DrawLine(tick, x0, py, x0 - y.MajorDivTickStyle.Length, py);
                     if (!y.LabelsVisible) continue;
                     string s = y.FormatValue(v, step);
                     SizeF sz = g.MeasureString(s, y.LabelsFont);
@@ -304,12 +302,12 @@ namespace Arction.WinForms.Charting
                     if (Math.Abs(y.LabelsAngle) == 90)
                     {
                         GraphicsState st = g.Save();
-                        g.TranslateTransform(x0 + dir * (4 + sz.Height), py);
+                        g.TranslateTransform(x0 - 4 - sz.Height, py);
                         g.RotateTransform(-90);
-                        g.DrawString(s, y.LabelsFont, b, -sz.Width / 2, right ? -sz.Height : 0);
+                        g.DrawString(s, y.LabelsFont, b, -sz.Width / 2, 0);
                         g.Restore(st);
                     }
-                    else g.DrawString(s, y.LabelsFont, b, right ? x0 + 6 : x0 - 6 - sz.Width, py - sz.Height / 2);
+                    else g.DrawString(s, y.LabelsFont, b, x0 - 6 - sz.Width, py - sz.Height / 2);
                 }
             string title = y.Title.Visible ? y.Title.Text : "";
             if (y.Units.Visible && y.Units.Text != "") title = (title + " [" + y.Units.Text + "]").Trim();
@@ -320,9 +318,9 @@ namespace Arction.WinForms.Charting
                 float cy = y.Title.VerticalAlign == YAxisTitleAlignmentVertical.Top ? top + sz.Width / 2
                     : y.Title.VerticalAlign == YAxisTitleAlignmentVertical.Bottom ? bottom - sz.Width / 2 : (top + bottom) / 2;
                 GraphicsState st = g.Save();
-                g.TranslateTransform(x0 + dir * (y.Title.DistanceToAxis + 8 + labelsExtent + (right ? 0 : sz.Height)), cy);
+                g.TranslateTransform(x0 - (y.Title.DistanceToAxis + 8 + labelsExtent + sz.Height), cy);
                 g.RotateTransform(-90);
-                g.DrawString(title, y.Title.Font, b, -sz.Width / 2, right ? -sz.Height : 0);
+                g.DrawString(title, y.Title.Font, b, -sz.Width / 2, 0);
                 g.Restore(st);
             }
         }
@@ -423,8 +421,12 @@ namespace Arction.WinForms.Charting
                         if (run.Count > 1) g.DrawLines(pen, run.ToArray());
                         else if (run.Count == 1) g.DrawLine(pen, run[0].X - 0.5f, run[0].Y, run[0].X + 0.5f, run[0].Y);
                 }
-            if (s.PointsVisible && pts.Count <= graph.Width * 2)
-                foreach (PointF p in pts) if (!float.IsNaN(p.X)) s.PointStyle.Draw(g, p.X, p.Y);
+            if (s.PointsVisible)
+            {
+                HashSet<long> drawn = new HashSet<long>();
+                foreach (PointF p in pts)
+                    if (!float.IsNaN(p.X) && drawn.Add(((long)(int)p.X << 32) | (uint)(int)p.Y)) s.PointStyle.Draw(g, p.X, p.Y);
+            }
         }
 
         void DrawBand(Graphics g, Band b, Rectangle graph)
@@ -473,12 +475,7 @@ namespace Arction.WinForms.Charting
         {
             AxisX x = XAxisOf(m.AssignXAxisIndex);
             float px = x == null ? graph.Left : x.ValueToCoord(m.XValue) + m.Offset.X;
-            float cy;
-            AxisY y = YAxisOf(m.AssignYAxisIndex);
-            if (m.VerticalPosition == ChartEventMarkerVerticalPosition.Lower) cy = graph.Bottom - m.Symbol.Height / 2;
-            else if (m.VerticalPosition == ChartEventMarkerVerticalPosition.AxisValue && y != null) cy = y.ValueToCoord(m.YValue);
-            else cy = graph.Top + m.Symbol.Height / 2;
-            cy = Math.Max(graph.Top + m.Symbol.Height / 2, Math.Min(graph.Bottom - m.Symbol.Height / 2, cy)) + m.Offset.Y;
+            float cy = (m.VerticalPosition == ChartEventMarkerVerticalPosition.Lower ? graph.Bottom - m.Symbol.Height / 2 : graph.Top + m.Symbol.Height / 2) + m.Offset.Y;
             return new RectangleF(px - m.Symbol.Width / 2, cy - m.Symbol.Height / 2, m.Symbol.Width, m.Symbol.Height);
         }
 
@@ -724,7 +721,6 @@ namespace Arction.WinForms.Charting
             dragItem = null;
             if (item != null)
             {
-                if ((finished == DragKind.BandBegin || finished == DragKind.BandEnd || finished == DragKind.BandMove) && dragMoved) ((Band)item).RaiseResizedByMouse();
                 item.RaiseMouseUp(e);
                 item.RaiseMouseClick(e);
             }

@@ -226,12 +226,8 @@ namespace Arction.WinForms.Charting.SeriesXY
         public ValuesChangedEventArgs(double begin, double end) { NewBeginValue = begin; NewEndValue = end; }
     }
 
-    public class BandResizedByMouseEventArgs : EventArgs
-    {
-        public double NewBeginValue { get; }
-        public double NewEndValue { get; }
-        public BandResizedByMouseEventArgs(double begin, double end) { NewBeginValue = begin; NewEndValue = end; }
-    }
+    /// <summary>The argument type of a band-resize handler the EFIChart holds (and does not attach).</summary>
+    public class BandResizedByMouseEventArgs : EventArgs { }
 
     /// <summary>A vertical band from ValueBegin to ValueEnd on the X axis; the mouse moves it or drags its edges.</summary>
     public class Band : SeriesBaseXY
@@ -240,7 +236,6 @@ namespace Arction.WinForms.Charting.SeriesXY
 
         public delegate void ValuesChangedEventHandler(object sender, ValuesChangedEventArgs e);
         public event ValuesChangedEventHandler ValuesChanged;
-        public event EventHandler<BandResizedByMouseEventArgs> ResizedByMouse;
 
         public Fill Fill { get; } = new Fill { Color = Color.FromArgb(80, 128, 128, 255), GradientColor = Color.FromArgb(80, 128, 128, 255) };
         public Color BorderColor { get; set; } = Color.Transparent;
@@ -260,8 +255,6 @@ namespace Arction.WinForms.Charting.SeriesXY
             ValuesChanged?.Invoke(this, new ValuesChangedEventArgs(begin, end));
             Changed();
         }
-
-        internal void RaiseResizedByMouse() { ResizedByMouse?.Invoke(this, new BandResizedByMouseEventArgs(begin, end)); }
     }
 
     /// <summary>A horizontal line at Value on its Y axis; the mouse drags it up and down.</summary>

@@ -36,9 +36,6 @@ namespace Arction.WinForms.Charting.Views.ViewXY
 
         protected override void RemoveItem(int index) { base.RemoveItem(index); owner.Changed(); }
         protected override void ClearItems() { base.ClearItems(); owner.Changed(); }
-
-        public void AddRange(IEnumerable<T> items) { foreach (T item in items) Add(item); }
-        public T[] ToArray() { T[] a = new T[Count]; CopyTo(a, 0); return a; }
     }
 
     public class PositionChangedEventArgs : EventArgs
