@@ -1,4 +1,5 @@
-// Stand-in for the LightningChart chart library: namespaces its callers import and that hold no type of their own here.
+// Stand-in for the LightningChart chart library: namespaces the parts import (C# needs them to exist) and that hold no
+// type the parts call.
 namespace Arction.WinForms.Charting.Panning { internal static class NamespaceHolder { } }
 namespace Arction.WinForms.Charting.Series2D { internal static class NamespaceHolder { } }
 namespace Arction.WinForms.Charting.Views.ViewXY.Tools { internal static class NamespaceHolder { } }
@@ -10,11 +11,3 @@ namespace Arction.WinForms.Charting.LineSeries { internal static class Namespace
 namespace Arction.WinForms.Charting.Markers { internal static class NamespaceHolder { } }
 namespace Arction.WinForms.Charting.FillPatterns { internal static class NamespaceHolder { } }
 namespace Arction.WinForms.Charting.LineStyles { internal static class NamespaceHolder { } }
-namespace Arction.WinForms.Charting.EventMarkers { internal static class NamespaceHolder { } }
-namespace Arction.WinForms.Charting.Titles { internal static class NamespaceHolder { } }
-namespace Arction.WinForms.Charting.Annotations { internal static class NamespaceHolder { } }
-namespace Arction.WinForms.Charting.SeriesXY { internal static class NamespaceHolder { } }
-namespace Arction.WinForms.Charting.Axes { internal static class NamespaceHolder { } }
-namespace Arction.WinForms.Charting.Views { internal static class NamespaceHolder { } }
-namespace Arction.WinForms.Charting.Views.ViewXY { internal static class NamespaceHolder { } }
-namespace Arction.WinForms.Charting { internal static class NamespaceHolder { } }
