@@ -129,7 +129,7 @@ namespace CurveLoading
                     // A row is rejected if its name fails the PacaL3WHK06 pattern, its size is 0,
                     // its type is outside 2, 4, 62, 64, 72 and 74, Var_ScalingID is empty, or both
                     // BreakPoint1_FactoryName and BreakPoint1_ScalingID are empty.
-                    if (!Regex.Match(curve.FactoryName, StaticClass.PacaL3WHK06, RegexOptions.IgnoreCase).Success || (curve.ByteSize == (uint)0) || (((curve.DataType != (uint)2) && (curve.DataType != (uint)4) && (curve.DataType != (uint)62) && (curve.DataType != (uint)64) && (curve.DataType != (uint)72) && (curve.DataType != (uint)74)) || (string.IsNullOrEmpty(curve.ScalingId) || (string.IsNullOrEmpty(curve.BreakPoint1FactoryName) && string.IsNullOrEmpty(curve.BreakPoint1ScalingId)))))
+                    if (!Regex.Match(curve.FactoryName, StaticClass.AnsiCrule, RegexOptions.IgnoreCase).Success || (curve.ByteSize == (uint)0) || (((curve.DataType != (uint)2) && (curve.DataType != (uint)4) && (curve.DataType != (uint)62) && (curve.DataType != (uint)64) && (curve.DataType != (uint)72) && (curve.DataType != (uint)74)) || (string.IsNullOrEmpty(curve.ScalingId) || (string.IsNullOrEmpty(curve.BreakPoint1FactoryName) && string.IsNullOrEmpty(curve.BreakPoint1ScalingId)))))
                     {
                         // Each rejected row gets a header line followed by one line per failed
                         // check, and a blank line ends the block.
@@ -139,33 +139,33 @@ namespace CurveLoading
                         errors.Append(curve.DataType);
                         errors.Append(" - Size: ");
                         errors.Append(curve.ByteSize);
-                        errors.Append(StaticClass.SmvaLj1nSSD);
-                        if (!Regex.Match(curve.FactoryName, StaticClass.PacaL3WHK06, RegexOptions.IgnoreCase).Success)
+                        errors.Append(StaticClass.ErrorLineEnd);
+                        if (!Regex.Match(curve.FactoryName, StaticClass.AnsiCrule, RegexOptions.IgnoreCase).Success)
                         {
                             errors.Append("   Factory name is not compliant to ANSI C rule");
-                            errors.Append(StaticClass.SmvaLj1nSSD);
+                            errors.Append(StaticClass.ErrorLineEnd);
                         }
                         if (curve.ByteSize == (uint)0)
                         {
                             errors.Append("   Size is 0.");
-                            errors.Append(StaticClass.SmvaLj1nSSD);
+                            errors.Append(StaticClass.ErrorLineEnd);
                         }
                         if ((curve.DataType != (uint)2) && (curve.DataType != (uint)4) && (curve.DataType != (uint)62) && (curve.DataType != (uint)64) && (curve.DataType != (uint)72) && (curve.DataType != (uint)74))
                         {
                             errors.Append("   Incorrect type, should be 2, 4, 62, 64, 72, 74");
-                            errors.Append(StaticClass.SmvaLj1nSSD);
+                            errors.Append(StaticClass.ErrorLineEnd);
                         }
                         if (string.IsNullOrEmpty(curve.ScalingId))
                         {
                             errors.Append("   Empty Var_ScalingID, should not be empty");
-                            errors.Append(StaticClass.SmvaLj1nSSD);
+                            errors.Append(StaticClass.ErrorLineEnd);
                         }
                         if (string.IsNullOrEmpty(curve.BreakPoint1ScalingId))
                         {
                             errors.Append("   Empty BreakPoint1_ScalingID, should not be empty if BreakPoint1_FactoryName is empty");
-                            errors.Append(StaticClass.SmvaLj1nSSD);
+                            errors.Append(StaticClass.ErrorLineEnd);
                         }
-                        errors.Append(StaticClass.SmvaLj1nSSD);
+                        errors.Append(StaticClass.ErrorLineEnd);
                         isValid = false;
                     }
                     else if (!validCurves.ContainsKey(curve.FactoryName))

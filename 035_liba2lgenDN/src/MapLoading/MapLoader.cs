@@ -112,7 +112,7 @@ namespace MapLoading
                     else if (dc.ColumnName == "Var_ScalingID")
                         map.RecordLayout = (string)row[dc];
                     else if (dc.ColumnName == "BreakPoint1_ScalingID")
-                        map.dayaKudoIfi = (string)row[dc];
+                        map.BkpXScalingId = (string)row[dc];
                     else if (dc.ColumnName == "BreakPoint1_Unit")
                         map.Display = (string)row[dc];
                     else if (dc.ColumnName == "BreakPoint1_Format")
@@ -130,7 +130,7 @@ namespace MapLoading
                     else if (dc.ColumnName == "BreakPoint2_ReferenceChannel")
                         map.Owner = (string)row[dc];
                     else if (dc.ColumnName == "BreakPoint1_FactoryName")
-                        map.kaiaKAxKIV9 = (string)row[dc];
+                        map.XAxisName = (string)row[dc];
                     else if (dc.ColumnName == "BreakPoint2_FactoryName")
                         map.Tag = (string)row[dc];
                     else if (dc.ColumnName == "Exportable")
@@ -147,7 +147,7 @@ namespace MapLoading
                     // A row is rejected if its name fails PacaL3WHK06, Address (NByte) is 0, Flags
                     // (Type) is outside 3, 5, 63, 65, 73 and 75, RecordLayout (Var_ScalingID) is
                     // empty, or either axis has both its factory name and its scaling ID empty.
-                    if (!Regex.Match(map.Name, StaticClass.PacaL3WHK06, RegexOptions.IgnoreCase).Success || (map.Address == (uint)0) || (((map.Flags != (uint)3) && (map.Flags != (uint)5) && (map.Flags != (uint)63) && (map.Flags != (uint)65) && (map.Flags != (uint)73) && (map.Flags != (uint)75)) || (string.IsNullOrEmpty(map.RecordLayout) || (string.IsNullOrEmpty(map.kaiaKAxKIV9) && string.IsNullOrEmpty(map.dayaKudoIfi)) || (string.IsNullOrEmpty(map.Tag) && string.IsNullOrEmpty(map.Source)))))
+                    if (!Regex.Match(map.Name, StaticClass.AnsiCrule, RegexOptions.IgnoreCase).Success || (map.Address == (uint)0) || (((map.Flags != (uint)3) && (map.Flags != (uint)5) && (map.Flags != (uint)63) && (map.Flags != (uint)65) && (map.Flags != (uint)73) && (map.Flags != (uint)75)) || (string.IsNullOrEmpty(map.RecordLayout) || (string.IsNullOrEmpty(map.XAxisName) && string.IsNullOrEmpty(map.BkpXScalingId)) || (string.IsNullOrEmpty(map.Tag) && string.IsNullOrEmpty(map.Source)))))
                     {
                         // The report layout matches the curve loader: a header line, one line per
                         // failure, then a blank line.
@@ -157,38 +157,38 @@ namespace MapLoading
                         errors.Append(map.Flags);
                         errors.Append(" - Size: ");
                         errors.Append(map.Address);
-                        errors.Append(StaticClass.SmvaLj1nSSD);
-                        if (!Regex.Match(map.Name, StaticClass.PacaL3WHK06, RegexOptions.IgnoreCase).Success)
+                        errors.Append(StaticClass.ErrorLineEnd);
+                        if (!Regex.Match(map.Name, StaticClass.AnsiCrule, RegexOptions.IgnoreCase).Success)
                         {
                             errors.Append("   Factory name is not compliant to ANSI C rule");
-                            errors.Append(StaticClass.SmvaLj1nSSD);
+                            errors.Append(StaticClass.ErrorLineEnd);
                         }
                         if (map.Address == (uint)0)
                         {
                             errors.Append("   Size is 0.");
-                            errors.Append(StaticClass.SmvaLj1nSSD);
+                            errors.Append(StaticClass.ErrorLineEnd);
                         }
                         if ((map.Flags != (uint)3) && (map.Flags != (uint)5) && (map.Flags != (uint)63) && (map.Flags != (uint)65) && (map.Flags != (uint)73) && (map.Flags != (uint)75))
                         {
                             errors.Append("   Incorrect type, should be 3, 5, 63, 65, 73, 75.");
-                            errors.Append(StaticClass.SmvaLj1nSSD);
+                            errors.Append(StaticClass.ErrorLineEnd);
                         }
                         if (string.IsNullOrEmpty(map.RecordLayout))
                         {
                             errors.Append("   Empty Var_ScalingID, should not be empty");
-                            errors.Append(StaticClass.SmvaLj1nSSD);
+                            errors.Append(StaticClass.ErrorLineEnd);
                         }
-                        if (string.IsNullOrEmpty(map.dayaKudoIfi))
+                        if (string.IsNullOrEmpty(map.BkpXScalingId))
                         {
                             errors.Append("   Empty BreakPoint1_ScalingID, should not be empty if BreakPoint1_FactoryName is empty");
-                            errors.Append(StaticClass.SmvaLj1nSSD);
+                            errors.Append(StaticClass.ErrorLineEnd);
                         }
                         if (string.IsNullOrEmpty(map.Source))
                         {
                             errors.Append("   Empty BreakPoint2_ScalingID, should not be empty if BreakPoint2_FactoryName is empty");
-                            errors.Append(StaticClass.SmvaLj1nSSD);
+                            errors.Append(StaticClass.ErrorLineEnd);
                         }
-                        errors.Append(StaticClass.SmvaLj1nSSD);
+                        errors.Append(StaticClass.ErrorLineEnd);
                         isValid = false;
                     }
                     else if (!validMaps.ContainsKey(map.Name))

@@ -37,7 +37,7 @@ namespace lib_a2lgen_DN
                 var key = new ScalingEntry {Id = o.Format3};
                 // The scaling entry for a table name is taken from the list without a presence
                 // check.
-                scalingList.Scalings.TryGetValue(key.Id, out var value);
+                scalingList.ScalingsById.TryGetValue(key.Id, out var value);
                 // Sets the shared entry to the 1:1 identity (Max 0, MaxEdit 1, Min 1, MinEdit 0),
                 // so the limits below are worked out on raw values. Later readers of this entry
                 // see these values too.
@@ -66,14 +66,14 @@ namespace lib_a2lgen_DN
                     var key = new ScalingEntry {Id = o.Format3};
                     // An unknown scaling id counts as one error and stops this record. The lines
                     // already appended to output are kept.
-                    if (!scalingList.Scalings.ContainsKey(key.Id))
+                    if (!scalingList.ScalingsById.ContainsKey(key.Id))
                     {
                         warnings.Append("Var_ScalingID >").Append(o.Format3)
                             .Append("< not found!!! Variable name : ").Append(o.FactoryName).Append(StaticClass.LineEnding);
                         errorCount++;
                         return;
                     }
-                    scalingList.Scalings.TryGetValue(key.Id, out var value);
+                    scalingList.ScalingsById.TryGetValue(key.Id, out var value);
                     offset = value.Max;
                     factor = value.MaxEdit;
                     ratio = value.Min;
@@ -121,7 +121,7 @@ namespace lib_a2lgen_DN
                 .Append(StaticClass.LineEnding);
             // The description becomes a display identifier only when it matches the graph filter.
             // Otherwise the line is left out.
-            if (new Regex(StaticClass.graph_filter, RegexOptions.IgnoreCase).Match(o.Description).Success)
+            if (new Regex(StaticClass.IdentifierPattern, RegexOptions.IgnoreCase).Match(o.Description).Success)
             {
                 output.Append(sOffset).Append("\t").Append("DISPLAY_IDENTIFIER ").Append(o.Description)
                     .Append(StaticClass.LineEnding);
@@ -194,7 +194,7 @@ namespace lib_a2lgen_DN
                 output.Append(sOffset).Append("\t").Append("MAX_REFRESH 6 1").Append(StaticClass.LineEnding);
                 output.Append(sOffset).Append("\t").Append("READ_ONLY").Append(StaticClass.LineEnding);
             }
-            if (new Regex(StaticClass.graph_filter, RegexOptions.IgnoreCase).Match(o.Description).Success)
+            if (new Regex(StaticClass.IdentifierPattern, RegexOptions.IgnoreCase).Match(o.Description).Success)
             {
                 output.Append(sOffset).Append("\t").Append("DISPLAY_IDENTIFIER ").Append(o.Description)
                     .Append(StaticClass.LineEnding);
@@ -236,7 +236,7 @@ namespace lib_a2lgen_DN
             if (!string.IsNullOrEmpty(o.Format3))
             {
                 var key = new ScalingEntry {Id = o.Format3};
-                if (!scalingList.Scalings.ContainsKey(key.Id))
+                if (!scalingList.ScalingsById.ContainsKey(key.Id))
                 {
                     warnings.Append("Var_ScalingID >").Append(o.Format3).Append("< not found!!! Variable name : ")
                         .Append(o.FactoryName)
@@ -245,7 +245,7 @@ namespace lib_a2lgen_DN
                     return;
                 }
 
-                scalingList.Scalings.TryGetValue(key.Id, out var value);
+                scalingList.ScalingsById.TryGetValue(key.Id, out var value);
                 // The 1:1 identity is Max 0, MaxEdit 1, Min 1 and MinEdit 0. Any other value is
                 // reported.
                 if ((value.Max != 0.0 || value.MaxEdit != 1.0 || value.Min != 1.0 ||
@@ -340,7 +340,7 @@ namespace lib_a2lgen_DN
 
         private void WriteGroups()
         {
-            foreach (KeyValuePair<string, AxisEntry> keyValuePair in Groups.Entries)
+            foreach (KeyValuePair<string, AxisEntry> keyValuePair in Groups.Values)
             {
                 var entry = keyValuePair.Value;
                 // Timeout acts as a kind code. 1 is a plain group, 6 and 50 are axis groups, and
@@ -348,12 +348,12 @@ namespace lib_a2lgen_DN
                 switch (entry.Timeout)
                 {
                     case 1:
-                        WriteGroup(entry, false);
+                        WriteCharacteristic(entry, false);
                         output.Append(StaticClass.LineEnding);
                         break;
                     case 6:
                     case 50:
-                        WriteAxisGroup(entry);
+                        WriteAsciiCharacteristic(entry);
                         output.Append(StaticClass.LineEnding);
                         break;
                 }
@@ -388,7 +388,7 @@ namespace lib_a2lgen_DN
                 Suffix = o.Format3,
                 Version = o.ReferenceChannel
             };
-            WriteGroup(entry, true);
+            WriteCharacteristic(entry, true);
         }
     }
 }

@@ -157,7 +157,7 @@ namespace lib_a2lgen_DN
             output.Append(StaticClass.ErrorLineEnd);
             // A DISPLAY_IDENTIFIER is written only when the symbol matches the shared pattern. The
             // match ignores case, and a symbol that does not match leaves the keyword out.
-            if (Regex.Match(var.Symbol, StaticClass.DisplayIdentifierPattern, RegexOptions.IgnoreCase).Success)
+            if (Regex.Match(var.Symbol, StaticClass.IdentifierPattern, RegexOptions.IgnoreCase).Success)
             {
                 output.Append(s).Append("\t" + "DISPLAY_IDENTIFIER ").Append(var.Symbol);
                 output.Append(StaticClass.ErrorLineEnd);
@@ -236,7 +236,7 @@ namespace lib_a2lgen_DN
             output.Append(StaticClass.ErrorLineEnd);
             output.Append(s + "\t" + "NUMBER ").Append(FormatPlain(var.Access));
             output.Append(StaticClass.ErrorLineEnd);
-            if (Regex.Match(var.Symbol, StaticClass.DisplayIdentifierPattern, RegexOptions.IgnoreCase).Success)
+            if (Regex.Match(var.Symbol, StaticClass.IdentifierPattern, RegexOptions.IgnoreCase).Success)
             {
                 output.Append(s + "\t" + "DISPLAY_IDENTIFIER ").Append(var.Symbol);
                 output.Append(StaticClass.ErrorLineEnd);

@@ -36,8 +36,8 @@ namespace lib_a2lgen_DN
                 output.Append(s).Append("\t").Append("TAB_VERB ").Append("\"").Append("%3.0").Append("\"").Append(" ").Append("\"").Append("\"").Append(StaticClass.NewLine);
                 output.Append(s).Append("\t").Append("COMPU_TAB_REF ").Append(ObjSingleLable.ScalingId).Append(StaticClass.NewLine);
 
-                calScaling.Name = ObjSingleLable.ScalingId;
-                scalingList.SetClassConvFactors.TryGetValue(calScaling.Name, out objScaling);
+                calScaling.Id = ObjSingleLable.ScalingId;
+                scalingList.ScalingsById.TryGetValue(calScaling.Id, out objScaling);
                 objScaling.Min = 1.000;
                 objScaling.Max = 0.000;
                 objScaling.MinEdit = 0.000;
@@ -52,9 +52,9 @@ namespace lib_a2lgen_DN
                 output.Append(s).Append("\t").Append("COEFFS").Append(StaticClass.NewLine);
                 output.Append(s).Append("\t").Append("0").Append(StaticClass.NewLine);
 
-                calScaling.Name = ObjSingleLable.ScalingId;
+                calScaling.Id = ObjSingleLable.ScalingId;
 
-                if (!scalingList.SetClassConvFactors.ContainsKey(calScaling.Name))
+                if (!scalingList.ScalingsById.ContainsKey(calScaling.Id))
                 {
                     warnings.Append("Var_ScalingID >").Append(ObjSingleLable.ScalingId).Append("< not found!!! Variable name : ").Append(ObjSingleLable.FactoryName).Append(StaticClass.NewLine);
                     errorCount++;
@@ -65,7 +65,7 @@ namespace lib_a2lgen_DN
                 }
                 else
                 {
-                    objScaling = scalingList.SetClassConvFactors[calScaling.Name];
+                    objScaling = scalingList.ScalingsById[calScaling.Id];
 
                     // The five lines after the leading 0 come from the scaling entry in the fixed
                     // order -MaxEdit, Max, 0, MinEdit, -Min. Together they form the six RAT_FUNC
@@ -93,9 +93,9 @@ namespace lib_a2lgen_DN
                 output.Append(s).Append("\t").Append("TAB_VERB ").Append("\"").Append("%3.0").Append("\"").Append(" ").Append("\"").Append("\"").Append(StaticClass.NewLine);
                 output.Append(s).Append("\t").Append("COMPU_TAB_REF ").Append(ObjSingleLable.BreakPoint1ScalingId).Append(StaticClass.NewLine);
 
-                calScaling.Name = ObjSingleLable.BreakPoint1ScalingId;
+                calScaling.Id = ObjSingleLable.BreakPoint1ScalingId;
                 // The indexer is used here, so this id must be present in SetClassConvFactors.
-                axisScaling = scalingList.SetClassConvFactors[calScaling.Name];
+                axisScaling = scalingList.ScalingsById[calScaling.Id];
                 axisScaling.Min = 1.000;
                 axisScaling.Max = 0.000;
                 axisScaling.MinEdit = 0.000;
@@ -111,9 +111,9 @@ namespace lib_a2lgen_DN
                 output.Append(s).Append("\t").Append("COEFFS").Append(StaticClass.NewLine);
                 output.Append(s).Append("\t").Append("0").Append(StaticClass.NewLine);
 
-                calScaling.Name = ObjSingleLable.BreakPoint1ScalingId;
+                calScaling.Id = ObjSingleLable.BreakPoint1ScalingId;
 
-                if (!scalingList.SetClassConvFactors.ContainsKey(calScaling.Name))
+                if (!scalingList.ScalingsById.ContainsKey(calScaling.Id))
                 {
                     warnings.Append("BreakPoint1_ScalingID >").Append(ObjSingleLable.BreakPoint1ScalingId).Append("< not found!!! Variable name : ").Append(ObjSingleLable.FactoryName).Append(StaticClass.NewLine);
                     errorCount++;
@@ -123,7 +123,7 @@ namespace lib_a2lgen_DN
                 }
                 else
                 {
-                    axisScaling = scalingList.SetClassConvFactors[calScaling.Name];
+                    axisScaling = scalingList.ScalingsById[calScaling.Id];
 
                     // The axis uses the same coefficient order as the value conversion. The fixed
                     // axis points further down are computed from these same four fields.
@@ -177,7 +177,7 @@ namespace lib_a2lgen_DN
             output.Append(s).Append("\t").Append("FORMAT ").Append(strCalFormat).Append(StaticClass.NewLine);
             
             //Add function identifier
-            if (Regex.Match(ObjSingleLable.VariableName, StaticClass._sFuncRegEx, RegexOptions.IgnoreCase).Success)
+            if (Regex.Match(ObjSingleLable.VariableName, StaticClass.IdentifierPattern, RegexOptions.IgnoreCase).Success)
             {
                 output.Append(s).Append("\t").Append("DISPLAY_IDENTIFIER ").Append(ObjSingleLable.VariableName).Append(StaticClass.NewLine);
             }
@@ -223,7 +223,7 @@ namespace lib_a2lgen_DN
             if ((ObjSingleLable.DataType == 2) && (ObjSingleLable.IsEquiSpaced == true))
             {
                 output.Append(s).Append("\t").Append("\t").Append("/begin FIX_AXIS_PAR_LIST").Append(StaticClass.NewLine);
-                StaticClass.Limits((int)ObjSingleLable.VarType, ObjSingleLable.IsSigned, out minRaw, out maxRaw);
+                StaticClass.GetValueRange((int)ObjSingleLable.SingleValueByteSize, ObjSingleLable.IsSigned, out minRaw, out maxRaw);
                 //Write the fix_axis_par_list
                 inc = ((ObjSingleLable.BreakPoint1Max - ObjSingleLable.BreakPoint1Min) / (ObjSingleLable.BreakPoint1Count - 1));
                 for (loop = 0; loop < ObjSingleLable.BreakPoint1Count; loop++)
@@ -363,8 +363,8 @@ namespace lib_a2lgen_DN
                 output.Append(s2).Append("\t").Append("TAB_VERB ").Append("\"").Append("%3.0").Append("\"").Append(" ").Append("\"").Append("\"").Append(StaticClass.NewLine);
                 output.Append(s2).Append("\t").Append("COMPU_TAB_REF ").Append(ObjSingleLabelIETK.ScalingId).Append(StaticClass.NewLine);
 
-                calScaling.Name = ObjSingleLabelIETK.ScalingId;
-                scalingList.SetClassConvFactors.TryGetValue(calScaling.Name, out ScalingEntry objScaling);
+                calScaling.Id = ObjSingleLabelIETK.ScalingId;
+                scalingList.ScalingsById.TryGetValue(calScaling.Id, out ScalingEntry objScaling);
                 objScaling.Min = 1.0;
                 objScaling.Max = 0.0;
                 objScaling.MinEdit = 0.0;
@@ -379,11 +379,11 @@ namespace lib_a2lgen_DN
                 output.Append(s2).Append("\t").Append("COEFFS").Append(StaticClass.NewLine);
                 output.Append(s2).Append("\t").Append("0").Append(StaticClass.NewLine);
 
-                calScaling.Name = ObjSingleLabelIETK.ScalingId;
+                calScaling.Id = ObjSingleLabelIETK.ScalingId;
 
 
                 // A missing scaling is warned and counted, and the block is skipped from here on.
-                if (!scalingList.SetClassConvFactors.ContainsKey(calScaling.Name))
+                if (!scalingList.ScalingsById.ContainsKey(calScaling.Id))
                 {
                     warnings.Append("Var_ScalingID >").Append(ObjSingleLabelIETK.ScalingId).Append("< not found!!! Variable name : ").Append(ObjSingleLabelIETK.FactoryName).Append(StaticClass.NewLine);
                     errorCount++;
@@ -391,7 +391,7 @@ namespace lib_a2lgen_DN
                 }
                 else
                 {
-                    scalingList.SetClassConvFactors.TryGetValue(calScaling.Name, out ScalingEntry objScaling);
+                    scalingList.ScalingsById.TryGetValue(calScaling.Id, out ScalingEntry objScaling);
                     // The coefficient order is the same as for curves: -MaxEdit, Max, 0, MinEdit,
                     // -Min.
                     output.Append(s2).Append("\t").Append(FormatDouble(objScaling.MaxEdit * -1, 'f')).Append(StaticClass.NewLine);
@@ -440,7 +440,7 @@ namespace lib_a2lgen_DN
             output.Append(s2).Append("\t").Append("FORMAT ").Append(strCalFormat).Append(StaticClass.NewLine);
 
             //Add function identifier
-            if (Regex.Match(ObjSingleLabelIETK.VariableName, StaticClass._sFuncRegEx, RegexOptions.IgnoreCase).Success)
+            if (Regex.Match(ObjSingleLabelIETK.VariableName, StaticClass.IdentifierPattern, RegexOptions.IgnoreCase).Success)
             {
                 output.Append(s2).Append("\t").Append("DISPLAY_IDENTIFIER ").Append(ObjSingleLabelIETK.VariableName).Append(StaticClass.NewLine);
             }

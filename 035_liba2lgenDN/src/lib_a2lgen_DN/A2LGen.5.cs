@@ -27,8 +27,8 @@ namespace lib_a2lgen_DN
                 output.Append(sP0 + "\t" + "TAB_VERB " + "\"" + "%3.0" + "\"" + " " + "\"" + "\"" + StaticClass.strLineEnd);
                 output.Append(sP0 + "\t" + "COMPU_TAB_REF " + currKnTab.RecordLayout + StaticClass.strLineEnd);
                 // edit calibrationScalingList
-                currScaling.ScalingId = currKnTab.RecordLayout;
-                scalingList.ScalingList.TryGetValue(currScaling.ScalingId, out currScaling);
+                currScaling.Id = currKnTab.RecordLayout;
+                scalingList.ScalingsById.TryGetValue(currScaling.Id, out currScaling);
                 currScaling.Min = 1;
                 currScaling.Max = 0;
                 currScaling.MinEdit = 0;
@@ -41,12 +41,12 @@ namespace lib_a2lgen_DN
                 output.Append(sP0 + "\t" + "\"" + currKnTab.LongIdentifier + "\"" + StaticClass.strLineEnd);
                 output.Append(sP0 + "\t" + "COEFFS" + StaticClass.strLineEnd);
                 output.Append(sP0 + "\t" + "0" + StaticClass.strLineEnd);
-                currScaling.ScalingId = currKnTab.RecordLayout;
+                currScaling.Id = currKnTab.RecordLayout;
                 // When the scaling is missing, the method leaves without writing the
                 // CHARACTERISTIC. The message goes to warnings and errorCount goes up by one.
-                if (scalingList.ScalingList.ContainsKey(currScaling.ScalingId))
+                if (scalingList.ScalingsById.ContainsKey(currScaling.Id))
                 {   // get Scaling for current Axis
-                    currScaling = scalingList.ScalingList[currScaling.ScalingId];
+                    currScaling = scalingList.ScalingsById[currScaling.Id];
                 }
                 else
                 {// error Scaling Id not found in calibrationScalingList
@@ -108,7 +108,7 @@ namespace lib_a2lgen_DN
             output.Append(sP0 + "\t" + "FORMAT " + cTabConv + StaticClass.strLineEnd);
             // DISPLAY_IDENTIFIER is written only when Unit matches pattAlphaNum. Otherwise the
             // line is left out.
-            if (Regex.Match(currKnTab.Unit, StaticClass.pattAlphaNum, RegexOptions.IgnoreCase).Success)
+            if (Regex.Match(currKnTab.Unit, StaticClass.IdentifierPattern, RegexOptions.IgnoreCase).Success)
             {
                 output.Append(sP0 + "\t" + "DISPLAY_IDENTIFIER " + currKnTab.Unit + StaticClass.strLineEnd);
             }
@@ -159,8 +159,8 @@ namespace lib_a2lgen_DN
                 output.Append(sP0 + "\t" + "TAB_VERB " + "\"" + "%3.0" + "\"" + " " + "\"" + "\"" + StaticClass.strLineEnd);
                 output.Append(sP0 + "\t" + "COMPU_TAB_REF " + brkPoint.ScalingId + StaticClass.strLineEnd);
                 // edit calibrationScalingList
-                currScaling.ScalingId = brkPoint.ScalingId;
-                scalingList.ScalingList.TryGetValue(currScaling.ScalingId, out currScaling);
+                currScaling.Id = brkPoint.ScalingId;
+                scalingList.ScalingsById.TryGetValue(currScaling.Id, out currScaling);
                 currScaling.Min = 1;
                 currScaling.Max = 0;
                 currScaling.MinEdit = 0;
@@ -173,10 +173,10 @@ namespace lib_a2lgen_DN
                 output.Append(sP0 + "\t" + "\"" + brkPoint.ReferenceChannel + "\"" + StaticClass.strLineEnd);
                 output.Append(sP0 + "\t" + "COEFFS" + StaticClass.strLineEnd);
                 output.Append(sP0 + "\t" + "0" + StaticClass.strLineEnd);
-                currScaling.ScalingId = brkPoint.ScalingId;
+                currScaling.Id = brkPoint.ScalingId;
                 // When the scaling is missing, the method returns before any AXIS_PTS block is
                 // written for this axis.
-                if (!scalingList.ScalingList.ContainsKey(currScaling.ScalingId))
+                if (!scalingList.ScalingsById.ContainsKey(currScaling.Id))
                 {   // error Scaling Id not found in calibrationScalingList
                     warnings.Append("BreakPoint1_ScalingID >" + brkPoint.ScalingId + "< not found!!! Variable name : " + brkPoint.FactoryName + StaticClass.strLineEnd);
                     errorCount++;
@@ -184,7 +184,7 @@ namespace lib_a2lgen_DN
                 }
                 else
                 {   // get Scaling for current Axis
-                    currScaling = scalingList.ScalingList[currScaling.ScalingId];
+                    currScaling = scalingList.ScalingsById[currScaling.Id];
                 }
                 // The COEFFS order is the same as for value blocks: 0, -MaxEdit, Max, 0, MinEdit,
                 // -Min. Changing the order or the signs here changes the axis conversion.
@@ -273,8 +273,8 @@ namespace lib_a2lgen_DN
                 output.Append(sP0 + "\t" + "TAB_VERB " + "\"" + "%3.0" + "\"" + " " + "\"" + "\"" + StaticClass.strLineEnd);
                 output.Append(sP0 + "\t" + "COMPU_TAB_REF " + currCurve.ScalingId + StaticClass.strLineEnd);
                 // edit calibrationScalingList
-                currScaling.ScalingId = currCurve.ScalingId;
-                scalingList.ScalingList.TryGetValue(currScaling.ScalingId, out currScaling);
+                currScaling.Id = currCurve.ScalingId;
+                scalingList.ScalingsById.TryGetValue(currScaling.Id, out currScaling);
                 currScaling.Min = 1;
                 currScaling.Max = 0;
                 currScaling.MinEdit = 0;
@@ -289,10 +289,10 @@ namespace lib_a2lgen_DN
                 output.Append(sP0 + "\t" + "\"" + currCurve.Unit + "\"" + StaticClass.strLineEnd);
                 output.Append(sP0 + "\t" + "COEFFS" + StaticClass.strLineEnd);
                 output.Append(sP0 + "\t" + "0" + StaticClass.strLineEnd);
-                currScaling.ScalingId = currCurve.ScalingId;
+                currScaling.Id = currCurve.ScalingId;
                 // When the scaling is missing, the method returns before the CURVE block is
                 // written. The message names the FactoryName.
-                if (!scalingList.ScalingList.ContainsKey(currScaling.ScalingId))
+                if (!scalingList.ScalingsById.ContainsKey(currScaling.Id))
                 {   // error Scaling Id not found in calibrationScalingList
                     warnings.Append("Var_ScalingID >" + currCurve.ScalingId + "< not found!!! Variable name : " + currCurve.FactoryName + StaticClass.strLineEnd);
                     errorCount++;
@@ -300,7 +300,7 @@ namespace lib_a2lgen_DN
                 }
                 else
                 {   // get Scaling for current Axis
-                    currScaling = scalingList.ScalingList[currScaling.ScalingId];
+                    currScaling = scalingList.ScalingsById[currScaling.Id];
                 }
                 // The COEFFS order is the same as in the other two writers: 0, -MaxEdit, Max, 0,
                 // MinEdit, -Min.
@@ -352,7 +352,7 @@ namespace lib_a2lgen_DN
             output.Append(sP0 + "\t" + FormatDouble(currCurve.MaxValue, 'f') + StaticClass.strLineEnd);
             output.Append(sP0 + "\t" + "FORMAT " + cTabConv + StaticClass.strLineEnd);
             // DISPLAY_IDENTIFIER is written only when VariableName matches pattAlphaNum.
-            if (Regex.Match(currCurve.VariableName, StaticClass.pattAlphaNum, RegexOptions.IgnoreCase).Success)
+            if (Regex.Match(currCurve.VariableName, StaticClass.IdentifierPattern, RegexOptions.IgnoreCase).Success)
             {
                 output.Append(sP0 + "\t" + "DISPLAY_IDENTIFIER " + currCurve.VariableName + StaticClass.strLineEnd);
             }
@@ -361,7 +361,7 @@ namespace lib_a2lgen_DN
             currBreakPoint.FactoryName = currCurve.BreakPoint1FactoryName;
             // The axis must already be present in sharedAxes under BreakPoint1FactoryName.
             // Otherwise the curve stops here and one error is counted.
-            if (!sharedAxes.Axes.ContainsKey(currBreakPoint.FactoryName))
+            if (!sharedAxes.SharedAxes.ContainsKey(currBreakPoint.FactoryName))
             {
                 warnings.Append("Shared Axis >" + currCurve.BreakPoint1FactoryName + "< not found!!!" + StaticClass.strLineEnd);
                 errorCount++;
@@ -369,7 +369,7 @@ namespace lib_a2lgen_DN
             }
             // From here on, the axis record comes from sharedAxes. The temporary record above only
             // carried the lookup key.
-            currBreakPoint = sharedAxes.Axes[currBreakPoint.FactoryName];
+            currBreakPoint = sharedAxes.SharedAxes[currBreakPoint.FactoryName];
 
             output.Append(sP0 + "\t" + "/begin AXIS_DESCR" + StaticClass.strLineEnd);
             output.Append(sP0 + "\t" + "\t" + "COM_AXIS" + StaticClass.strLineEnd);

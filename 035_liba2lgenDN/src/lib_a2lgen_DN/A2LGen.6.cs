@@ -1,4 +1,3 @@
-using Ini;
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -9,18 +8,6 @@ namespace lib_a2lgen_DN
 {
     public partial class A2LGen
     {
-        private readonly List<String> tableNames;
-        private CalibrationScalingList scalingList;
-        private Calibration.SharedAxes.MapCollection sharedAxes;
-        private StringBuilder output;
-        private StringBuilder warnings;
-
-        /// <summary>
-        /// This counts every logged problem: missing scalings, missing shared axes and out-of-range
-        /// monotonicity codes.
-        /// </summary>
-        private int errorCount = 0;
-
         /// <summary>
         /// Writes one MAP characteristic with two shared axes. It emits a conversion method named
         /// "&lt;Name&gt;.val.CONV" and then the characteristic, which refers to that method by
@@ -59,8 +46,8 @@ namespace lib_a2lgen_DN
                 // A layout listed in tableNames gets a verbal table conversion that points to the
                 // table with the same name, and Comment becomes the quoted "%3.0". The same
                 // Comment string is later reused as the characteristic's FORMAT.
-                conv.MethodName = p.RecordLayout;
-                scalingList.ScalingsById.TryGetValue(conv.MethodName, out ScalingEntry c);
+                conv.Id = p.RecordLayout;
+                scalingList.ScalingsById.TryGetValue(conv.Id, out ScalingEntry c);
                 c.Min = 1.0;
                 c.Max = 0.0;
                 c.MinEdit = 0.0;
@@ -87,9 +74,9 @@ namespace lib_a2lgen_DN
                     .Append("0")
                     .Append(StaticClass.ErrorLineEnd);
 
-                conv.MethodName = p.RecordLayout;
+                conv.Id = p.RecordLayout;
 
-                if (!scalingList.ScalingsById.ContainsKey(conv.MethodName))
+                if (!scalingList.ScalingsById.ContainsKey(conv.Id))
                 {
                     warnings.Append("Var_ScalingID >").Append(p.RecordLayout).Append("< not found!!! Variable name : ").Append(p.Name).Append(StaticClass.ErrorLineEnd);
                     errorCount++;
@@ -100,7 +87,7 @@ namespace lib_a2lgen_DN
                     return;
                 }
 
-                ScalingEntry cs = scalingList.ScalingsById[conv.MethodName];
+                ScalingEntry cs = scalingList.ScalingsById[conv.Id];
 
                 // The coefficient lines follow COEFFS and a leading 0 in this order: -MaxEdit,
                 // Max, 0, MinEdit, -Min. For MaxEdit=10, Max=2, MinEdit=0 and Min=1 they carry
@@ -201,7 +188,7 @@ namespace lib_a2lgen_DN
 
             // DISPLAY_IDENTIFIER is written only when Unit matches REGEX_IDENTIFIER, ignoring
             // case. Otherwise the line is left out.
-            if (Regex.Match(p.Unit, StaticClass.REGEX_IDENTIFIER, RegexOptions.IgnoreCase).Success)
+            if (Regex.Match(p.Unit, StaticClass.IdentifierPattern, RegexOptions.IgnoreCase).Success)
             {
                 output.Append(INDENT).Append("\t")
                 .Append("DISPLAY_IDENTIFIER ").Append(p.Unit)
@@ -247,7 +234,7 @@ namespace lib_a2lgen_DN
              .Append(StaticClass.ErrorLineEnd);
 
             output.Append(INDENT).Append("\t").Append("\t")
-              .Append(FormatDouble(axis.InputUpperLimit, 'f'))
+              .Append(FormatDouble(axis.MinEditValue, 'f'))
               .Append(StaticClass.ErrorLineEnd);
 
             output.Append(INDENT).Append("\t").Append("\t")
@@ -338,7 +325,7 @@ namespace lib_a2lgen_DN
              .Append(StaticClass.ErrorLineEnd);
 
             output.Append(INDENT).Append("\t").Append("\t")
-              .Append(FormatDouble(axis.InputUpperLimit, 'f'))
+              .Append(FormatDouble(axis.MinEditValue, 'f'))
               .Append(StaticClass.ErrorLineEnd);
 
             output.Append(INDENT).Append("\t").Append("\t")

@@ -28,8 +28,8 @@ public partial class A2LGen
       ad = "\"%3.0\"";
       output.Append(s).Append("\t").Append( "TAB_VERB ").Append("\"").Append("%3.0").Append( "\"").Append(" ").Append("\"").Append( "\"").Append(StaticClass.NewLine);
       output.Append(s).Append("\t").Append( "COMPU_TAB_REF ").Append(o.RecordLayout).Append( StaticClass.NewLine);
-      u.ScalingId = o.RecordLayout;
-      scalingList.Scalings.TryGetValue(u.ScalingId, out t);
+      u.Id = o.RecordLayout;
+      scalingList.ScalingsById.TryGetValue(u.Id, out t);
       t.Min = 1.0;
       t.Max = 0.0;
       t.MinEdit = 0.0;
@@ -42,16 +42,16 @@ public partial class A2LGen
       output.Append(s).Append("\t").Append( "\"").Append(o.LongIdentifier).Append( "\"").Append(StaticClass.NewLine);
       output.Append(s).Append("\t").Append( "COEFFS").Append( StaticClass.NewLine);
       output.Append(s).Append("\t").Append( "0").Append( StaticClass.NewLine);
-      u.ScalingId = o.RecordLayout;
+      u.Id = o.RecordLayout;
       // A missing scaling stops the method here after logging a warning and counting an error, so
       // nothing further is written for this map.
-      if (!scalingList.Scalings.ContainsKey(u.ScalingId)) {
+      if (!scalingList.ScalingsById.ContainsKey(u.Id)) {
         warnings.Append("Var_ScalingID >").Append(o.RecordLayout).Append( "< not found!!! Variable name : ");
         warnings.Append(o.Name).Append( StaticClass.NewLine);
         errorCount++;
         return;
       }
-      t = scalingList.Scalings[u.ScalingId];
+      t = scalingList.ScalingsById[u.Id];
       // The COEFFS are emitted in the order 0, -MaxEdit, Max, 0, MinEdit, -Min. The fixed-axis
       // loops below evaluate the same arrangement, so changing one side without the other makes
       // the points and the conversion disagree.
@@ -73,9 +73,9 @@ public partial class A2LGen
       ae = "\"%3.0\"";
       output.Append(s).Append("\t").Append( "TAB_VERB ").Append("\"").Append("%3.0").Append( "\"").Append(" ").Append("\"").Append( "\"").Append(StaticClass.NewLine);
       output.Append(s).Append("\t").Append( "COMPU_TAB_REF ").Append(o.BkpXScalingId).Append( StaticClass.NewLine);
-      u.ScalingId = o.BkpXScalingId;
+      u.Id = o.BkpXScalingId;
       // Unlike the value case, this indexer lookup has no existence check before it.
-      v = t = scalingList.Scalings[u.ScalingId];
+      v = t = scalingList.ScalingsById[u.Id];
       v.Min = 1.0;
       v.Max = 0.0;
       v.MinEdit = 0.0;
@@ -88,15 +88,15 @@ public partial class A2LGen
       output.Append(s).Append("\t").Append( "\"").Append(o.Display).Append( "\"").Append(StaticClass.NewLine);
       output.Append(s).Append("\t").Append( "COEFFS").Append( StaticClass.NewLine);
       output.Append(s).Append("\t").Append( "0").Append( StaticClass.NewLine);
-      u.ScalingId = o.BkpXScalingId;
-      if (!scalingList.Scalings.ContainsKey(u.ScalingId))
+      u.Id = o.BkpXScalingId;
+      if (!scalingList.ScalingsById.ContainsKey(u.Id))
       {
         warnings.Append("BreakPoint1_ScalingID >").Append(o.BkpXScalingId).Append( "< not found!!! Variable name : ");
         warnings.Append(o.Name).Append( StaticClass.NewLine);
         errorCount++;
         return;
       }
-      v = t = scalingList.Scalings[u.ScalingId];
+      v = t = scalingList.ScalingsById[u.Id];
       output.Append(s).Append("\t").Append( FormatDouble(-1.0 * t.MaxEdit, 'f')).Append( StaticClass.NewLine);
       output.Append(s).Append("\t").Append( FormatDouble(t.Max, 'f')).Append( StaticClass.NewLine);
       output.Append(s).Append("\t").Append( "0").Append( StaticClass.NewLine);
@@ -115,8 +115,8 @@ public partial class A2LGen
       af = "\"%3.0\"";
       output.Append(s).Append("\t").Append( "TAB_VERB ").Append("\"").Append("%3.0").Append( "\"").Append(" ").Append("\"").Append( "\"").Append(StaticClass.NewLine);
       output.Append(s).Append("\t").Append( "COMPU_TAB_REF ").Append(o.Source).Append( StaticClass.NewLine);
-      u.ScalingId = o.Source;
-      w = t = scalingList.Scalings[u.ScalingId];
+      u.Id = o.Source;
+      w = t = scalingList.ScalingsById[u.Id];
       w.Min = 1.0;
       w.Max = 0.0;
       w.MinEdit = 0.0;
@@ -128,15 +128,15 @@ public partial class A2LGen
       output.Append(s).Append("\t").Append( "\"").Append(o.Category).Append( "\"").Append(StaticClass.NewLine);
       output.Append(s).Append("\t").Append( "COEFFS").Append( StaticClass.NewLine);
       output.Append(s).Append("\t").Append( "0").Append( StaticClass.NewLine);
-      u.ScalingId = o.Source;
-      if (!scalingList.Scalings.ContainsKey(u.ScalingId))
+      u.Id = o.Source;
+      if (!scalingList.ScalingsById.ContainsKey(u.Id))
       {
         warnings.Append("BreakPoint2_ScalingID >").Append(o.Source).Append( "< not found!!! Variable name : ");
         warnings.Append(o.Name).Append(StaticClass.NewLine);
         errorCount++;
         return;
       }
-      w = t = scalingList.Scalings[u.ScalingId];
+      w = t = scalingList.ScalingsById[u.Id];
       output.Append(s).Append("\t").Append( FormatDouble(-1.0 * t.MaxEdit, 'f')).Append( StaticClass.NewLine);
       output.Append(s).Append("\t").Append( FormatDouble(t.Max, 'f')).Append( StaticClass.NewLine);
       output.Append(s).Append("\t").Append( "0").Append( StaticClass.NewLine);
@@ -372,7 +372,7 @@ public partial class A2LGen
 
       if (r.Flags is 63 or 65)
       {
-        WriteExtendedCharacteristic(r);
+        WriteCharacteristic2(r);
         output.Append(StaticClass.NewLine);
       }
     }

@@ -32,7 +32,7 @@ namespace lib_a2lgen_DN
                 // A group block is written only when at least one of the five collections lists
                 // this id, so ids that nothing references produce no block; the root group below
                 // must use the same test or it would name sub-groups that were never defined.
-                if (this.Groups.GroupNames.Contains(item2.Id) || this.calibrationCurves.GroupNames.Contains(item2.Id) || this.calibrationMaps.GroupNames.Contains(item2.Id) || this.sharedAxes.GroupNames.Contains(item2.Id) || this.Measurements.GroupNames.Contains(item2.Id))
+                if (this.Groups.GroupIds.Contains(item2.Id) || this.calibrationCurves.GroupNames.Contains(item2.Id) || this.calibrationMaps.GroupNames.Contains(item2.Id) || this.sharedAxes.GroupIds.Contains(item2.Id) || this.Measurements.GroupIds.Contains(item2.Id))
                 {
                     this.output.Append(text).Append("/begin GROUP ").Append(item2.Id).Append(" \"")
                         .Append(item2.VariableName)
@@ -47,7 +47,7 @@ namespace lib_a2lgen_DN
                     // axes, then channels at address 1024. Names come out in the enumeration order
                     // of each dictionary, and nothing removes a name that occurs in more than one
                     // collection.
-                    foreach (KeyValuePair<string, A2LGen.AxisEntry> parameterBoolean in this.Groups.Entries)
+                    foreach (KeyValuePair<string, A2LGen.AxisEntry> parameterBoolean in this.Groups.Values)
                     {
                         A2LGen.AxisEntry value = parameterBoolean.Value;
                         if (value.GroupNames.Contains(item2.Id))
@@ -82,7 +82,7 @@ namespace lib_a2lgen_DN
                         }
                     }
 
-                    foreach (KeyValuePair<string, A2LGen.AxisRecord> parameterMap in this.sharedAxes.Axes)
+                    foreach (KeyValuePair<string, A2LGen.AxisRecord> parameterMap in this.sharedAxes.SharedAxes)
                     {
                         A2LGen.AxisRecord value4 = parameterMap.Value;
                         if (value4.GroupIds.Contains(item2.Id))
@@ -165,7 +165,7 @@ namespace lib_a2lgen_DN
                 A2LGen.GroupEntry item3 = item.Value;
                 // This repeats the membership test used for the group blocks, so that every
                 // sub-group listed here has a matching GROUP block above.
-                if (this.Groups.GroupNames.Contains(item3.Id) || this.calibrationCurves.GroupNames.Contains(item3.Id) || this.calibrationMaps.GroupNames.Contains(item3.Id) || this.sharedAxes.GroupNames.Contains(item3.Id) || this.Measurements.GroupNames.Contains(item3.Id))
+                if (this.Groups.GroupIds.Contains(item3.Id) || this.calibrationCurves.GroupNames.Contains(item3.Id) || this.calibrationMaps.GroupNames.Contains(item3.Id) || this.sharedAxes.GroupIds.Contains(item3.Id) || this.Measurements.GroupIds.Contains(item3.Id))
                 {
                     this.output.Append(text).Append("\t").Append("\t")
                         .Append(item3.Id)
@@ -487,7 +487,7 @@ namespace lib_a2lgen_DN
             internal string RecordLayout;
             internal string DataType;
             internal List<string> ReferencedNames;
-            internal string Description;
+            internal string BkpXScalingId;
             internal string Source;
             internal string Display;
             internal string Category;
@@ -496,7 +496,7 @@ namespace lib_a2lgen_DN
             internal string Function;
             internal string Group;
             internal string Owner;
-            internal string Remark;
+            internal string XAxisName;
             internal string Tag;
         }
 

@@ -56,7 +56,7 @@ namespace lib_a2lgen_DN
 
             internal string ScalingId;
 
-            internal string Format;
+            internal string AxisScalingId;
 
             internal string ReferenceChannel;
 
@@ -120,6 +120,8 @@ namespace lib_a2lgen_DN
             internal string ReferenceChannel;
 
             internal List<string> GroupIds;
+
+            internal string FormatString;
         }
 
         private struct ProjectInfo

@@ -13,8 +13,8 @@ using System.Text.RegularExpressions;
 using CurveLoading;
 using GroupLoading;
 using MapLoading;
-using Segments;
-using SharedAxisLoading;
+using NByte;
+using Calibration.SharedAxes;
 
 namespace lib_a2lgen_DN
 {
@@ -33,8 +33,8 @@ namespace lib_a2lgen_DN
 
         private CalibrationScalingList scalingList;
         private GroupLoader calibrationGroups;
-        private Storage.ChannelList Measurements;
-        private Grouping.AxisCollection Groups;
+        private Calibration.Channels.ChannelList Measurements;
+        private Calibration.Values.AxisCollection Groups;
         private CurveLoader calibrationCurves;
         private MapLoader calibrationMaps;
         private MapCollection sharedAxes;
@@ -225,7 +225,7 @@ namespace lib_a2lgen_DN
                 }
 
                 bool errCode3;
-                Measurements = new Storage.ChannelList(deviceData, languageCode, warnings, out errCode3);
+                Measurements = new Calibration.Channels.ChannelList(deviceData, languageCode, warnings, out errCode3);
 
                 if (!deviceData.Tables.Contains("CalibrationValues"))
                 {
@@ -235,7 +235,7 @@ namespace lib_a2lgen_DN
 
                 bool errCode4;
                 // The presence of CalibrationValues is what guards the AxisCollection build.
-                Groups = new Grouping.AxisCollection(deviceData, languageCode, warnings, out errCode4);
+                Groups = new Calibration.Values.AxisCollection(deviceData, languageCode, warnings, out errCode4);
 
                 if (!deviceData.Tables.Contains("CalibrationCurves"))
                 {
@@ -998,13 +998,13 @@ namespace lib_a2lgen_DN
             output.Append("/* Start Curves */").Append(StaticClass.LongSep).Append(StaticClass.LongSep);
 
             // false writes curves with their own axes, and true writes curves with shared axes.
-            WriteCurves(false);
+            WriteAllEntries(false);
             output.Append("/* Start Maps */").Append(StaticClass.LongSep).Append(StaticClass.LongSep);
 
             WriteAll(false);
             output.Append("/* Start Curves - Shared Axes*/").Append(StaticClass.LongSep).Append(StaticClass.LongSep);
 
-            WriteCurves(true);
+            WriteAllEntries(true);
             output.Append("/* Start Maps - Shared Axes*/").Append(StaticClass.LongSep).Append(StaticClass.LongSep);
 
             WriteAll(true);

@@ -29,7 +29,7 @@ namespace lib_a2lgen_DN
             case "ID":
               // Casts throw if a cell holds DBNull or another type, so every listed column must be
               // filled for each row.
-              sCalibrationScalingList.ID = (string)item[column];
+              sCalibrationScalingList.Id = (string)item[column];
               break;
 
             case "O1":
@@ -52,7 +52,7 @@ namespace lib_a2lgen_DN
           }
         }
         // Add throws on a repeated ID, so IDs must be unique in the table.
-        ScalingsById.Add(sCalibrationScalingList.ID, sCalibrationScalingList);
+        ScalingsById.Add(sCalibrationScalingList.Id, sCalibrationScalingList);
       }
     }
   }

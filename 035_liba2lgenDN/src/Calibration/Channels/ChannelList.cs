@@ -102,7 +102,7 @@ namespace Calibration.Channels
               break;
 
             case "O1":
-              tmp.Offset1 = (double)item[column];
+              tmp.MaxValue = (double)item[column];
               break;
 
             case "G1":
@@ -135,7 +135,7 @@ namespace Calibration.Channels
             case "Min":
               tmp.BreakPoint1Min = (double)item[column];
               // The flag is set only when the column exists, even if the value is 0.
-              tmp.HasMin = true;
+              tmp.BreakPointFlag = true;
               break;
 
             case "Max":
@@ -152,7 +152,7 @@ namespace Calibration.Channels
               break;
 
             case "Format":
-              tmp.Format = (string)item[column];
+              tmp.FormatString = (string)item[column];
               break;
 
             case "Signed":

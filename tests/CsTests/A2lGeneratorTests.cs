@@ -1,0 +1,81 @@
+using System;
+using System.Data;
+using System.IO;
+using System.Text.RegularExpressions;
+using lib_a2lgen_DN;
+using Xunit;
+
+public class A2lGeneratorTests
+{
+    static readonly string Templates = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "Templates");
+
+    // A device made from the shipped template, with one channel, one calibration value and their scaling added.
+    static string MakeDevice(string valueScaling)
+    {
+        string dir = Path.Combine(Path.GetTempPath(), "a2lgen_tests_" + Guid.NewGuid().ToString("N"));
+        Directory.CreateDirectory(dir);
+        var ds = new DataSet();
+        ds.ReadXml(Path.Combine(Templates, "template.XML"), XmlReadMode.ReadSchema);
+        ds.Tables["CalibrationScalings"].Rows.Add("SPEED", 0.25, 0.0, 0.0, 1.0);
+        ds.Tables["Channels"].Rows.Add("engine_speed", "4000", "EngineSpeed", "EngineSpeed", "Engine speed", "Engine speed", 0, "rpm", 2, false, 0, "SPEED", 0.0, 16383.75, 0.0, 8000.0, "0.0", "", true);
+        ds.Tables["CalibrationValues"].Rows.Add("idle_target", "MAIN", "2000", "IdleTarget", "IdleTarget", "Idle speed target", "Idle speed target", 1, "rpm", 2, 2, false, 0, valueScaling, 0.0, 16383.75, 500.0, 1500.0, "0.00", "", true);
+        string device = Path.Combine(dir, "ENGINE.XML");
+        ds.WriteXml(device, XmlWriteMode.WriteSchema);
+        return device;
+    }
+
+    static string Flat(string text) => Regex.Replace(text, @"\s+", " ");
+
+    [Fact]
+    public void DeviceAndIniGiveMeasurementAndCharacteristicWithNamesAddressesAndConversion()
+    {
+        string device = MakeDevice("SPEED");
+        string a2l = Path.ChangeExtension(device, ".a2l");
+
+        int code = new Lib_a2lgen_DN().A2lgenDoA2L(Path.Combine(Templates, "a2lgen.ini"), device, a2l, 1, 0);
+
+        Assert.True(code == 0, File.ReadAllText(Path.Combine(Path.GetDirectoryName(a2l), "ENGINE_error.log")));
+        string text = Flat(File.ReadAllText(a2l));
+        Assert.Contains("/begin A2ML", text);
+        Assert.Contains("/begin MOD_COMMON \"\" BYTE_ORDER MSB_LAST /end MOD_COMMON", text);
+        // raw = 4 * physical: the COEFFS invert physical = raw * G1 (0.25)
+        Assert.Contains("/begin COMPU_METHOD engine_speed.CONV \"Engine speed\" RAT_FUNC \"%3.1\" \"rpm\" COEFFS 0 -1.000000 0.000000 0 0.000000 -0.250000 /end COMPU_METHOD", text);
+        Assert.Contains("/begin MEASUREMENT engine_speed \"Engine speed\" UWORD engine_speed.CONV 0 0 0.000000 16383.750000 FORMAT \"%3.1\" ECU_ADDRESS 0x4000 DISPLAY_IDENTIFIER EngineSpeed", text);
+        Assert.Contains("/begin COMPU_METHOD idle_target.val.CONV \"\" RAT_FUNC \"%4.2\" \"rpm\" COEFFS 0 -1.000000 0.000000 0 0.000000 -0.250000 /end COMPU_METHOD", text);
+        Assert.Contains("/begin CHARACTERISTIC idle_target \"Idle speed target\" VALUE 0x2000 ValueUnsignedWord 0 idle_target.val.CONV 500.000000 1500.000000 EXTENDED_LIMITS 0.000000 16383.750000 FORMAT \"%4.2\" DISPLAY_IDENTIFIER IdleTarget", text);
+        Assert.Contains("/begin RECORD_LAYOUT ValueUnsignedWord", text);
+        Assert.EndsWith("/end MODULE /end PROJECT ", text);
+    }
+
+    [Fact]
+    public void MissingDeviceFileGivesCode5AndItsText()
+    {
+        var lib = new Lib_a2lgen_DN();
+        string missing = Path.Combine(Path.GetTempPath(), "a2lgen_no_such_device.XML");
+
+        int code = lib.A2lgenDoA2L(Path.Combine(Templates, "a2lgen.ini"), missing, "", 0, 0);
+        string message = "";
+        lib.A2lgenGetError(code, ref message, 255);
+
+        Assert.Equal(5, code);
+        Assert.Equal("Error: Device file does not exist!!!", message);
+        Assert.False(File.Exists(Path.ChangeExtension(missing, ".a2l")));
+    }
+
+    [Fact]
+    public void ScalingTheDeviceLacksIsLoggedWithTheVariableAndGivesCode9()
+    {
+        string device = MakeDevice("NO_SUCH_SCALING");
+        string a2l = Path.ChangeExtension(device, ".a2l");
+        var lib = new Lib_a2lgen_DN();
+
+        int code = lib.A2lgenDoA2L(Path.Combine(Templates, "a2lgen.ini"), device, a2l, 1, 0);
+        string message = "";
+        lib.A2lgenGetError(code, ref message, 255);
+
+        Assert.Equal(9, code);
+        Assert.Equal("Check error log file for details!!!", message);
+        Assert.Contains("Var_ScalingID >NO_SUCH_SCALING< not found!!! Variable name : idle_target", File.ReadAllText(Path.Combine(Path.GetDirectoryName(a2l), "ENGINE_error.log")));
+        Assert.DoesNotContain("/begin CHARACTERISTIC idle_target", File.ReadAllText(a2l));
+    }
+}
