@@ -56,7 +56,7 @@ namespace lib_a2lgen_DN
 
             internal string ScalingId;
 
-            internal string AxisScalingId;
+            internal string CalibrationTypeId;
 
             internal string ReferenceChannel;
 

@@ -110,10 +110,10 @@ namespace Calibration.SharedAxes
               }
               break;
             case "CalibrationTypeID":
-              tmp.ScalingId = (string)item[column];
+              tmp.CalibrationTypeId = (string)item[column];
               break;
             case "BreakPoint1_ScalingID":
-              tmp.AxisScalingId = (string)item[column];
+              tmp.ScalingId = (string)item[column];
               break;
             case "BreakPoint1_Unit":
               tmp.ReferenceChannel = (string)item[column];
@@ -141,12 +141,12 @@ namespace Calibration.SharedAxes
         if (tmp.IsExportable == true)
         {
           // An entry is rejected if its name breaks the ANSI C rule, its size is 0, its type is
-          // not 60 or 61, or either scaling ID is empty.
+          // not 60 or 61, or its scaling ID or calibration type is empty.
           if (!Regex.Match(tmp.FactoryName, StaticClass.AnsiCrule, RegexOptions.IgnoreCase).Success ||
               (tmp.ByteSize == 0) ||
               ((tmp.DataType != 60) && (tmp.DataType != 61)) ||
               string.IsNullOrEmpty(tmp.ScalingId) ||
-              string.IsNullOrEmpty(tmp.AxisScalingId)
+              string.IsNullOrEmpty(tmp.CalibrationTypeId)
              )
           {
             // Missing scaling IDs still reject the entry but get no detail line of their own.
