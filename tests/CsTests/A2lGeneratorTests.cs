@@ -48,6 +48,29 @@ public class A2lGeneratorTests
     }
 
     [Fact]
+    public void SharedAxisConvertsByItsBreakPointScalingNotItsCalibrationType()
+    {
+        string device = MakeDevice("SPEED");
+        var ds = new DataSet();
+        ds.ReadXml(device, XmlReadMode.ReadSchema);
+        var axes = ds.Tables["CalibrationSharedAxes"];
+        foreach (var column in new[] { "Address", "CalibrationTypeID", "BreakPoint1_ScalingID", "BreakPoint1_Format" })
+            axes.Columns.Add(column);
+        axes.Columns.Add("Type", typeof(int));
+        axes.Columns.Add("NByte", typeof(int));
+        axes.Columns.Add("BreakPoint1_Count", typeof(int));
+        axes.Rows.Add("axis_rpm", "5000", "MAIN", "SPEED", "0", 60, 5, 5);
+        ds.WriteXml(device, XmlWriteMode.WriteSchema);
+        string a2l = Path.ChangeExtension(device, ".a2l");
+
+        Assert.Equal(0, new Lib_a2lgen_DN().A2lgenDoA2L(Path.Combine(Templates, "a2lgen.ini"), device, a2l, 0, 0));
+
+        string text = Flat(File.ReadAllText(a2l));
+        Assert.Contains("/begin COMPU_METHOD axis_rpm.bkp.CONV \"Conversione bkp\" RAT_FUNC \"%1.0\" \"\" COEFFS 0 -1.000000 0.000000 0 0.000000 -0.250000 /end COMPU_METHOD", text);
+        Assert.Contains("/begin AXIS_PTS axis_rpm \"\" 0x5000 NO_INPUT_QUANTITY Com_Axis_Byte 0 axis_rpm.bkp.CONV 5", text);
+    }
+
+    [Fact]
     public void MissingDeviceFileGivesCode5AndItsText()
     {
         var lib = new Lib_a2lgen_DN();
