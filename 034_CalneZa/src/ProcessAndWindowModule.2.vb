@@ -33,4 +33,24 @@ Partial Public Module ProcessAndWindowModule
         Return Not FindProcessByWindowNameBool("ELVENO_ECTDN_MAINMENU_MSG_MANAGER")
     End Function
 
+    ''' <summary>
+    ''' The start check of the device programs: the suite's Bin folder must be there, since the
+    ''' device-database service and the tools are started from it.
+    ''' </summary>
+    Public Function CheckECTDbServiceMain(ByVal applicationName As String, ByVal binFolder As String) As Boolean
+        If System.IO.Directory.Exists(binFolder) Then Return True
+        MsgBox("Can't find the " & applicationName & " installation folder:" & vbCrLf & binFolder, MsgBoxStyle.Critical, "Error")
+        Return False
+    End Function
+
+    ''' <summary>Starts FileName with commandline and returns its process without waiting; Nothing when it can't start.</summary>
+    Public Function ExecProcessLetGoAndReturnProcess(ByVal FileName As String, Optional ByVal commandline As String = "") As Process
+        Try
+            Return Process.Start(New ProcessStartInfo(FileName, commandline) With {.UseShellExecute = False})
+        Catch ex As Exception
+            SuperDebugPrint("catch: " & ex.Message)
+            Return Nothing
+        End Try
+    End Function
+
 End Module

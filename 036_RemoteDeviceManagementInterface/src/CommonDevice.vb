@@ -33,6 +33,8 @@ Public Interface IRemoteDeviceManagementInterface
     Function SetCommonDeviceSpok(DeviceName As String, Spok As String()) As Boolean
 
     Function Version() As Long
+    ''' <summary>Empties the server's cache of read device files, so the next reads come from disk.</summary>
+    Sub ClearDatasetDictionary()
 End Interface
 Module Module1
 

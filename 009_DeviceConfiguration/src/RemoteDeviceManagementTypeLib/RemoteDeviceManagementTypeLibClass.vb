@@ -383,5 +383,9 @@ Public Class RemoteDeviceManagementTypeLibClass
         Return True
     End Function
 
+    Public Sub ClearDatasetDictionary() Implements IRemoteDeviceManagementInterface.ClearDatasetDictionary
+        _datasetCache = New DatasetDictionary(10)
+    End Sub
+
 End Class
 End Namespace

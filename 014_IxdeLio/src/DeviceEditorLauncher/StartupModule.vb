@@ -1,5 +1,4 @@
 Imports System.Windows.Forms
-Imports ECTSBLibrary2
 Imports DorroLio
 Imports CalneZa
 Imports IxdeLio.Generico
@@ -39,28 +38,28 @@ Module StartupModule
         ' failures, so 0 means success. If no option is set, the exit code is 0.
         If SharedVars.SlaveMode = True Then
             Dim ResCount As Integer = 0
-            If Light_ECTDN.CommandLineOptions.ImportElfArgument.Length > 0 Then
+            If Light_ECTDN.CommandLineOptions.ValidateFileName.Length > 0 Then
                 DeviceManagement.DeviceFileOperations.ImportElfFile(ResCount)
-            ElseIf Light_ECTDN.CommandLineOptions.DeviceIdArgument.Length > 0 Then
-                Dim DeviceIndexBase As Integer = SharedVars.ECTDevicesXMLClassObj.GetDevice_DeviceIndex_FromDeviceIDInAnyForm(Light_ECTDN.CommandLineOptions.DeviceIdArgument)
+            ElseIf Light_ECTDN.CommandLineOptions.AddDescriptorTarget.Length > 0 Then
+                Dim DeviceIndexBase As Integer = SharedVars.ECTDevicesXMLClassObj.GetDevice_DeviceIndex_FromDeviceIDInAnyForm(Light_ECTDN.CommandLineOptions.AddDescriptorTarget)
 
                 ' An ID that cannot be found here adds no failure.
                 If DeviceIndexBase >= 0 Then
-                    If DeviceManagement.DeviceFileOperations.HandleDeviceById(DeviceIndexBase) Then
+                    If DeviceManagement.DeviceFileOperations.ImportDeviceDescriptor(DeviceIndexBase) Then
                         ResCount += 0
                     Else
                         ResCount += 1
                     End If
                 End If
-            ElseIf Light_ECTDN.CommandLineOptions.NewDeviceId.Length > 0 Then
-                If DeviceManagement.DeviceFileOperations.TryCreateDevice(Light_ECTDN.CommandLineOptions.NewDeviceId, Light_ECTDN.CommandLineOptions.NewDeviceKind, Light_ECTDN.CommandLineOptions.NewDeviceName) Then
+            ElseIf Light_ECTDN.CommandLineOptions.CreateFileName.Length > 0 Then
+                If DeviceManagement.DeviceFileOperations.TryCreateDevice(Light_ECTDN.CommandLineOptions.CreateFileName, Light_ECTDN.CommandLineOptions.CreateNumber, Light_ECTDN.CommandLineOptions.CreateName) Then
                     ResCount += 0
                 Else
                     ResCount += 1
                 End If
-            ElseIf Light_ECTDN.CommandLineOptions.ArgumentDeviceId.Length > 0 Then
-                Dim DeviceIndexBase As Integer = SharedVars.ECTDevicesXMLClassObj.GetDevice_DeviceIndex_FromDeviceIDInAnyForm(Light_ECTDN.CommandLineOptions.ArgumentDeviceId)
-                If DeviceIndexBase >= 0 Then DeviceManagement.DeviceFileOperations.ProcessDeviceWithArgument(DeviceIndexBase, Light_ECTDN.CommandLineOptions.DeviceArgument)
+            ElseIf Light_ECTDN.CommandLineOptions.PasswordProtectFile.Length > 0 Then
+                Dim DeviceIndexBase As Integer = SharedVars.ECTDevicesXMLClassObj.GetDevice_DeviceIndex_FromDeviceIDInAnyForm(Light_ECTDN.CommandLineOptions.PasswordProtectFile)
+                If DeviceIndexBase >= 0 Then DeviceManagement.DeviceFileOperations.SetDevicePassword(DeviceIndexBase, Light_ECTDN.CommandLineOptions.ProtectionPassword)
                 ' The result depends on OperationSucceeded even when the device was not found and
                 ' nothing was run.
                 If Light_ECTDN.CommandLineOptions.OperationSucceeded Then
@@ -68,15 +67,15 @@ Module StartupModule
                 Else
                     ResCount += 1
                 End If
-            ElseIf Light_ECTDN.CommandLineOptions.MacroDeviceId.Length > 0 Then
-                Dim DeviceIndexBase As Integer = SharedVars.ECTDevicesXMLClassObj.GetDevice_DeviceIndex_FromDeviceIDInAnyForm(Light_ECTDN.CommandLineOptions.MacroDeviceId)
+            ElseIf Light_ECTDN.CommandLineOptions.UnprotectFile.Length > 0 Then
+                Dim DeviceIndexBase As Integer = SharedVars.ECTDevicesXMLClassObj.GetDevice_DeviceIndex_FromDeviceIDInAnyForm(Light_ECTDN.CommandLineOptions.UnprotectFile)
                 If DeviceIndexBase >= 0 Then DeviceManagement.DeviceFileOperations.ReadDeviceMacro(DeviceIndexBase)
                 If Light_ECTDN.CommandLineOptions.OperationSucceeded Then
                     ResCount += 0
                 Else
                     ResCount += 1
                 End If
-            ElseIf Light_ECTDN.CommandLineOptions.Asap2DeviceId <> "" And Light_ECTDN.CommandLineOptions.Asap2OutputPath <> "" And Light_ECTDN.CommandLineOptions.Asap2Option <> "" Then
+            ElseIf Light_ECTDN.CommandLineOptions.Asap2ExportDeviceFileName <> "" And Light_ECTDN.CommandLineOptions.Asap2ExportOutputFile <> "" And Light_ECTDN.CommandLineOptions.Asap2ExportIniFile <> "" Then
                 Dim Ris As Integer = DeviceManagement.DeviceFileOperations.ExportAsap2Device()
                 ResCount += Ris
             End If
@@ -175,11 +174,11 @@ Module StartupModule
 
     End Sub
     Public Function GetDeviceSettingsPath() As String
-        GetDeviceSettingsPath = Folders.Directory_Common_ECT & "\DeviceSettings.XML"
+        GetDeviceSettingsPath = EvneZa.Directory_Common_ECT & "\DeviceSettings.XML"
     End Function
 
     Public Function GetChannelNavigationSettingsPath() As String
-        GetChannelNavigationSettingsPath = Folders.Directory_Common_ECT & "\ChannelNavigationBarSettings.XML"
+        GetChannelNavigationSettingsPath = EvneZa.Directory_Common_ECT & "\ChannelNavigationBarSettings.XML"
     End Function
 
     Public Sub InitializeMenusAndSettings()
@@ -205,14 +204,14 @@ Module StartupModule
         Call SetLanguagesArray()
 
         Dim aStrToAdd(-1) As String
-        extern_tullo = VoceDiDatabaseMenu(SharedVars, "ToolTip", "LIKEOPERATOR", aStrToAdd)
+        extern_tullo = IxdeLioSharedFunctionsModule.VoceDiDatabaseMenu(SharedVars, "ToolTip", "LIKEOPERATOR", aStrToAdd)
     End Sub
 
     Private Sub EnsureDeviceDirectory()
         ' A failure to create the folder is only logged, and startup continues.
-        If Not System.IO.Directory.Exists(ECTSBLibrary2.Folders.GET_Directory_Data_ECT("") & "\DEVICE\") Then
+        If Not System.IO.Directory.Exists(CalneZa.EvneZa.GET_Directory_Data_ECT("") & "\DEVICE\") Then
             Try
-                System.IO.Directory.CreateDirectory(ECTSBLibrary2.Folders.GET_Directory_Data_ECT("") & "\DEVICE\")
+                System.IO.Directory.CreateDirectory(CalneZa.EvneZa.GET_Directory_Data_ECT("") & "\DEVICE\")
             Catch
                 Call SuperDebugPrint("catch")
             End Try

@@ -13,9 +13,7 @@ Imports Remotable32AgentStartStop
 Imports Remotable32AgentInterface
 #End If
 Imports RemoteDeviceManagementInterface
-Imports ECTSBLibrary2
 Imports ECTSCLibrary2
-Imports ECTSBUILibraryAC
 Imports CalneZa
 Imports CalneZa.CommonModuleAC
 Imports CalneZa.EvneZa
@@ -43,7 +41,7 @@ Friend Module DeviceFileOperations
         Dim full_anyform_sourcedevice_path As String
         Dim full_anyform_destinationDevice_path As String
         Dim full_source_root_Microsofttemplateprogram As String
-        full_source_root_Microsofttemplateprogram = Folders.GET_Directory_Installation_ECT("") & "\templates\template.XML"
+        full_source_root_Microsofttemplateprogram = EvneZa.GET_Directory_Installation_ECT("") & "\templates\template.XML"
         If Not IO.File.Exists(full_source_root_Microsofttemplateprogram) Then
             If Not SharedVars.SlaveMode Then Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 40, New String() {full_source_root_Microsofttemplateprogram})
             Return False
@@ -94,7 +92,7 @@ Friend Module DeviceFileOperations
                 Else
                     Dim str_error_or_ok As String = ""
                     Dim offline_address As ULong
-                    If (GetOfflineAddressFromContent(devnome, str_error_or_ok, offline_address, -1)) Then
+                    If (GetOfflineAddressFromContent(False, devnome, str_error_or_ok, offline_address)) Then
                         ' Only 1 to 255 is accepted. Zero is rejected because a customAddress of 0
                         ' is the value that means "ask the user", and anything above a Byte
                         ' re-prompts.
@@ -192,16 +190,16 @@ Friend Module DeviceFileOperations
                 ' cancel leaves the password empty.
                 If password = "" Then
                     Do
-                        Dim inputBoxSettings As New CustomInputBoxModule.FrmCustomInputBox_var_type With {
-                          .promptMessage = "Input password:",
-                          .title = "Password",
-                          .defaultValue = password,
+                        Dim inputBoxSettings As New CalneZa.CommonModuleAC.FrmCustomInputBox_var_type With {
+                          .Prompt = "Input password:",
+                          .titolo = "Password",
+                          .default_Renamed = password,
                           .defaultLength = Len(password),
                           .cancel = False,
                           .multiline = False,
-                          .passwordMode = True
+                          .ParolaMode = True
                       }
-                        Dim CustomInputBox As New ECTSBUILibraryAC.FrmCustomInputBox With {
+                        Dim CustomInputBox As New CalneZa.frmCustomInputBox With {
                            .frmCustomInputBox_var = inputBoxSettings
                        }
                         Dim scalemulti As Single = ECTSCLibrary2.ScreenInfo.GetScreenBasedMultiplier(CustomInputBox)
@@ -209,7 +207,7 @@ Friend Module DeviceFileOperations
                         CType(CustomInputBox, Form).ShowDialog()
                         ' Trailing spaces are trimmed, so "abc " and "abc" count as the same
                         ' password.
-                        password = RTrim(CustomInputBox.frmCustomInputBox_var.resultValue)
+                        password = RTrim(CustomInputBox.frmCustomInputBox_var.Risultato)
                         Dim cancel_var As Boolean = CustomInputBox.frmCustomInputBox_var.cancel
                         CustomInputBox.Dispose()
                         If cancel_var Then
@@ -225,22 +223,22 @@ Friend Module DeviceFileOperations
                         ' The confirmation repeats until both entries match. A cancel here clears
                         ' the first password too.
                         Do
-                            Dim inputBoxSettings As New CustomInputBoxModule.FrmCustomInputBox_var_type With {
-                         .promptMessage = "Input password again:",
-                         .title = "Password",
-                         .defaultValue = password2,
+                            Dim inputBoxSettings As New CalneZa.CommonModuleAC.FrmCustomInputBox_var_type With {
+                         .Prompt = "Input password again:",
+                         .titolo = "Password",
+                         .default_Renamed = password2,
                          .defaultLength = Len(password2),
                          .cancel = False,
                          .multiline = False,
-                         .passwordMode = True
+                         .ParolaMode = True
                      }
-                            Dim CustomInputBox As New ECTSBUILibraryAC.FrmCustomInputBox With {
+                            Dim CustomInputBox As New CalneZa.frmCustomInputBox With {
                            .frmCustomInputBox_var = inputBoxSettings
                        }
                             Dim scalemulti As Single = ECTSCLibrary2.ScreenInfo.GetScreenBasedMultiplier(CustomInputBox)
                             CustomInputBox.CaricoValori(Nothing, "", scalemulti)
                             CType(CustomInputBox, Form).ShowDialog()
-                            password2 = RTrim(CustomInputBox.frmCustomInputBox_var.resultValue)
+                            password2 = RTrim(CustomInputBox.frmCustomInputBox_var.Risultato)
                             Dim cancel_var As Boolean = CustomInputBox.frmCustomInputBox_var.cancel
                             CustomInputBox.Dispose()
                             If cancel_var Then
@@ -309,7 +307,7 @@ Friend Module DeviceFileOperations
         End If
         Dim VooltVersion_Updated As Boolean = False
         Dim NewCrypted As Boolean = False, NewCompressed As Boolean = False
-        SharedVars.ECTDevicesXMLClassObj.MyWrite_DEVICE_MACRO(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, device.DeviceDataSet, deviceIndex, True, True, devicePassword, VooltVersion_Updated, NewCrypted, NewCompressed)
+        CommandLineOptions.OperationSucceeded = SharedVars.ECTDevicesXMLClassObj.MyWrite_DEVICE_MACRO(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, device.DeviceDataSet, deviceIndex, True, True, devicePassword, VooltVersion_Updated, NewCrypted, NewCompressed)
         ' The encryption and compression flags reported by the write are stored and the devices
         ' XML is saved, so the list reflects the new state.
         SharedVars.ECTDevicesXMLClassObj.SetdatabaseIsEncrypted(deviceIndex, NewCrypted, NewCompressed)
@@ -344,7 +342,7 @@ Friend Module DeviceFileOperations
         ' The descriptor import and the save happen only when the first validation passes.
         If ris Then
             Using myDescrittore As New ECTDescriptor(SharedVars, device)
-                myDescrittore.ImportaDescrittore(device, basedevice, CommandLineOptions.full_fileinput_path, False)
+                myDescrittore.ImportaDescrittore(device, basedevice, CommandLineOptions.AddDescriptorFile, False)
                 Dim ris2 As Boolean = SimpleDatabaseValidation(SharedVars, device, basedevice, displayerror, devicetoreload, modifieddevice)
             End Using
 
@@ -383,7 +381,7 @@ Friend Module DeviceFileOperations
         Dim return_with_integrity_error_restored As Boolean = False
         Dim oldmessage As String = ""
         ' The filled dataset is disposed unused, and only the effects of the read itself remain.
-        SharedVars.ECTDevicesXMLClassObj.MyRead_DEVICE_MACRO(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, SharedVars.MyAlterParameter, dataSet1, CleanMultiDeviceSuffix(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(deviceIndex)), cancel_open, Interminate_changes_in_actual_calibration, return_with_integrity_error_restored, oldmessage, False, return_with_checksum_error, return_with_Tooling_error_healed, True, True)
+        CommandLineOptions.OperationSucceeded = SharedVars.ECTDevicesXMLClassObj.MyRead_DEVICE_MACRO(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, SharedVars.MyAlterParameter, dataSet1, SharedVars.ECTDevicesXMLClassObj.CleanMultiDeviceSuffix(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(deviceIndex)), cancel_open, Interminate_changes_in_actual_calibration, return_with_integrity_error_restored, oldmessage, False, return_with_checksum_error, return_with_Tooling_error_healed, True, True)
         dataSet1.Dispose()
     End Sub
 
@@ -391,10 +389,10 @@ Friend Module DeviceFileOperations
         Dim cancel_open As Boolean = False
         ' Only an .ELF file, with the extension compared case-insensitively, triggers the copy and
         ' source-file creation.
-        If CommandLineOptions.FileToOpen <> "" And Path.GetExtension(CommandLineOptions.FileToOpen).ToUpper = ".ELF" Then
+        If CommandLineOptions.ValidateSecondFileName <> "" And Path.GetExtension(CommandLineOptions.ValidateSecondFileName).ToUpper = ".ELF" Then
             cancel_open = True
             Dim myindex As Integer
-            myindex = SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseIndex_FromDeviceIDInAnyForm(CommandLineOptions.CurrentDevicePath)
+            myindex = SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseIndex_FromDeviceIDInAnyForm(CommandLineOptions.ValidateFileName)
             If Not myindex < 0 Then
                 Dim DeviceBaseNaME As String
                 Dim DeviceBaseFullNAMEinBaseform As String
@@ -403,18 +401,18 @@ Friend Module DeviceFileOperations
 
                 Dim mydirname As String = IO.Path.GetDirectoryName(DeviceBaseFullNAMEinBaseform)
 
-                Dim destElfFile_FullPath As String = IO.Path.Combine(mydirname, "ELF", IO.Path.GetFileName(CommandLineOptions.FileToOpen))
+                Dim destElfFile_FullPath As String = IO.Path.Combine(mydirname, "ELF", IO.Path.GetFileName(CommandLineOptions.ValidateSecondFileName))
                 ' The paths are compared ignoring case so an ELF file already in the device's ELF
                 ' folder is not copied onto itself. Copy errors are ignored.
-                If CommandLineOptions.FileToOpen.ToUpper <> destElfFile_FullPath.ToUpper Then
+                If CommandLineOptions.ValidateSecondFileName.ToUpper <> destElfFile_FullPath.ToUpper Then
                     Try
-                        IO.File.Copy(CommandLineOptions.FileToOpen, destElfFile_FullPath, True)
+                        IO.File.Copy(CommandLineOptions.ValidateSecondFileName, destElfFile_FullPath, True)
                     Catch ex As Exception
                     End Try
                 End If
 
                 'Se il source code non esiste
-                Dim destSrcFile_FullPath As String = IO.Path.Combine(mydirname, DeviceBaseNaME & "." & IO.Path.GetFileNameWithoutExtension(CommandLineOptions.FileToOpen)) & ".XML"
+                Dim destSrcFile_FullPath As String = IO.Path.Combine(mydirname, DeviceBaseNaME & "." & IO.Path.GetFileNameWithoutExtension(CommandLineOptions.ValidateSecondFileName)) & ".XML"
                 ' The source XML is named base name, dot, ELF file name. It is created only when
                 ' missing, and an existing one is reused as is.
                 If Not IO.File.Exists(destSrcFile_FullPath) Then
@@ -425,11 +423,11 @@ Friend Module DeviceFileOperations
                     ' name.
                     Dim tmpfile As String = System.IO.Path.GetTempFileName()
                     Try
-                        IO.File.Copy(CommandLineOptions.CurrentDevicePath, tmpfile, True)
+                        IO.File.Copy(CommandLineOptions.ValidateFileName, tmpfile, True)
                     Catch ex As Exception
                     End Try
                     Dim multidevicemodel As Integer
-                    multidevicemodel = SharedVars.ECTDevicesXMLClassObj.GetDevice_DeviceIndex_FromDeviceIDInAnyForm(CommandLineOptions.CurrentDevicePath)
+                    multidevicemodel = SharedVars.ECTDevicesXMLClassObj.GetDevice_DeviceIndex_FromDeviceIDInAnyForm(CommandLineOptions.ValidateFileName)
                     Dim DS As New DataSet
                     Dim vistobasedevice As Boolean
                     Dim modified As Boolean
@@ -437,13 +435,13 @@ Friend Module DeviceFileOperations
                     Dim databaseissequred As Boolean
                     Dim integrityrestored As Boolean
                     Dim comment As String = ""
-                    SharedVars.ECTDevicesXMLClassObj.MyRead_DEVICE_MACRO(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, SharedVars.MyAlterParameter, DS, CleanMultiDeviceSuffix(CommandLineOptions.CurrentDevicePath), vistobasedevice, databaseissequred, integrityrestored, comment, False, modified, devencrypted, False, True)
+                    SharedVars.ECTDevicesXMLClassObj.MyRead_DEVICE_MACRO(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, SharedVars.MyAlterParameter, DS, SharedVars.ECTDevicesXMLClassObj.CleanMultiDeviceSuffix(CommandLineOptions.ValidateFileName), vistobasedevice, databaseissequred, integrityrestored, comment, False, modified, devencrypted, False, True)
                     ' Only row 0 of ELFData is updated.
-                    DS.Tables("ELFData").Rows(0).Item("ELFName") = Path.GetFileNameWithoutExtension(CommandLineOptions.FileToOpen)
+                    DS.Tables("ELFData").Rows(0).Item("ELFName") = Path.GetFileNameWithoutExtension(CommandLineOptions.ValidateSecondFileName)
                     SharedVars.ECTDevicesXMLClassObj.MyWrite_DEVICE_MACRO(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, DS, multidevicemodel, False, False, "", vistobasedevice, modified, devencrypted)
                     DS.Dispose()
-                    IO.File.Copy(CommandLineOptions.CurrentDevicePath, destSrcFile_FullPath, True)
-                    IO.File.Copy(tmpfile, CommandLineOptions.CurrentDevicePath, True)
+                    IO.File.Copy(CommandLineOptions.ValidateFileName, destSrcFile_FullPath, True)
+                    IO.File.Copy(tmpfile, CommandLineOptions.ValidateFileName, True)
                     Try
                         IO.File.Delete(tmpfile)
                     Catch ex As Exception
@@ -455,12 +453,12 @@ Friend Module DeviceFileOperations
                 End If
                 ' From here on, validation targets the source file for this ELF file, whether it
                 ' was just created or already existed.
-                CommandLineOptions.CurrentDevicePath = destSrcFile_FullPath
+                CommandLineOptions.ValidateFileName = destSrcFile_FullPath
             End If
         End If
 
         Dim device_index As Integer
-        device_index = SharedVars.ECTDevicesXMLClassObj.GetDevice_DeviceIndex_FromDeviceIDInAnyForm(CommandLineOptions.CurrentDevicePath)
+        device_index = SharedVars.ECTDevicesXMLClassObj.GetDevice_DeviceIndex_FromDeviceIDInAnyForm(CommandLineOptions.ValidateFileName)
         If Not device_index < 0 Then
             Dim loadinbackground As Boolean = False
             Using currentDevice As New ECTDevice(SharedVars, loadinbackground, device_index)
@@ -468,7 +466,7 @@ Friend Module DeviceFileOperations
                     Dim mybasedevice As New ElfClass
                     Dim titolo As String = Determina_titolo_filedialog(SharedVars, "OPEN_ELF_TITLE", "STANDARD_OPEN")
                     Dim msgElfErrTitle As String
-                    msgElfErrTitle = VoceDiDatabaseMenu(SharedVars, "frmDeviceEditor", "LISTTITLE_FIXED_ERRORS", Nothing)
+                    msgElfErrTitle = IxdeLioSharedFunctionsModule.VoceDiDatabaseMenu(SharedVars, "frmDeviceEditor", "LISTTITLE_FIXED_ERRORS", Nothing)
                     Dim displayerror As Boolean = False
                     Dim devicetoreload As Boolean = False
                     CommandLineOptions.DeviceValidationResult = SimpleDatabaseValidation(SharedVars, currentDevice, mybasedevice, displayerror, cancel_open, devicetoreload)
@@ -568,17 +566,17 @@ Friend Module DeviceFileOperations
 
 
         ' -1 means no language was given, so the currently selected language is used.
-        If CommandLineOptions.ASAP2_Language_number = -1 Then
-            CommandLineOptions.ASAP2_Language_number = SharedVars.extern_Selected_Language
+        If CommandLineOptions.Asap2ExportLanguage = -1 Then
+            CommandLineOptions.Asap2ExportLanguage = SharedVars.extern_Selected_Language
         End If
 
         Dim IncompatibleDuplicateSubgroupIDList As New List(Of IncompatibleDuplicateSubGroupIDClass)
 
         Dim Cumulativo_Device_Index As Integer
-        Cumulativo_Device_Index = SharedVars.ECTDevicesXMLClassObj.GetDevice_DeviceIndex_FromDeviceIDInAnyForm(CommandLineOptions.ASAP2_MainDeviceID)
+        Cumulativo_Device_Index = SharedVars.ECTDevicesXMLClassObj.GetDevice_DeviceIndex_FromDeviceIDInAnyForm(CommandLineOptions.Asap2ExportDeviceFileName)
         ' The index must be greater than 0. Index 0 is treated like a missing device and gives
         ' 1001.
-        If Cumulativo_Device_Index > 0 Then
+        If Cumulativo_Device_Index >= 0 Then
             Using CumulativeDevice As New ECTDevice(SharedVars, False, Cumulativo_Device_Index)
                 ' Each check opens its own ECTDevice. A later failing check overwrites an earlier
                 ' code, so 1010 wins over 1011, which wins over 1009.
@@ -589,7 +587,7 @@ Friend Module DeviceFileOperations
             End Using
             If Not ASAP2_ExportEven_on_Replace_DisplayIdentifier_With_ASAP3Name Then
                 Using CumulativeDevice As New ECTDevice(SharedVars, False, Cumulativo_Device_Index)
-                    If Not CheckIfAllAsap2ExportableVariablesHaveValidNames(CumulativeDevice, "VarNameL" & CommandLineOptions.ASAP2_Language_number) Then
+                    If Not CheckIfAllAsap2ExportableVariablesHaveValidNames(CumulativeDevice, "VarNameL" & CommandLineOptions.Asap2ExportLanguage) Then
                         messaggioerrore = 1011
                     End If
                 End Using
@@ -604,7 +602,7 @@ Friend Module DeviceFileOperations
             ' The export runs only when every check passed.
             If messaggioerrore = 0 Then
 
-                ExportASAP2(SharedVars, CommandLineOptions.ASAP2_MainDeviceID, CommandLineOptions.ASAP2_Language_number, ASAP2_ExportEven_on_Replace_DisplayIdentifier_With_ASAP3Name, ASAP2_ExportEven_on_Replace_Name_With_ASAP3Name, ASAP2_ExportEven_on_Replace_related_channel_with_label_if_missing, CommandLineOptions.ASAP2_replace_period_on_identifier, CommandLineOptions.ASAP2_replace_number_on_identifier, CommandLineOptions.ASAP2_replace_iterator_on_identifier, CommandLineOptions.ASAP2_replace_Slash_on_identifier, messaggioerrore)
+                ExportASAP2(SharedVars, CommandLineOptions.Asap2ExportDeviceFileName, CommandLineOptions.Asap2ExportLanguage, ASAP2_ExportEven_on_Replace_DisplayIdentifier_With_ASAP3Name, ASAP2_ExportEven_on_Replace_Name_With_ASAP3Name, ASAP2_ExportEven_on_Replace_related_channel_with_label_if_missing, CommandLineOptions.ASAP2_replace_period_on_identifier, CommandLineOptions.ASAP2_replace_number_on_identifier, CommandLineOptions.ASAP2_replace_iterator_on_identifier, CommandLineOptions.ASAP2_replace_Slash_on_identifier, messaggioerrore)
             End If
         Else
             messaggioerrore = 1001
@@ -626,7 +624,7 @@ Friend Module DeviceFileOperations
         Dim Interminate_changes_in_actual_calibration As Boolean = False
         Dim Return_with_integrity_error_restored As Boolean = False
         Dim oldmessage As String = ""
-        If SharedVars.ECTDevicesXMLClassObj.MyRead_DEVICE_MACRO(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, SharedVars.MyAlterParameter, rwDatasetvar, CleanMultiDeviceSuffix(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(deviceIndex)), dum2, Interminate_changes_in_actual_calibration, Return_with_integrity_error_restored, oldmessage, Not SharedVars.SlaveMode, return_with_checksum_error, return_with_Tooling_error_healed, False, True) Then
+        If SharedVars.ECTDevicesXMLClassObj.MyRead_DEVICE_MACRO(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, SharedVars.MyAlterParameter, rwDatasetvar, SharedVars.ECTDevicesXMLClassObj.CleanMultiDeviceSuffix(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(deviceIndex)), dum2, Interminate_changes_in_actual_calibration, Return_with_integrity_error_restored, oldmessage, Not SharedVars.SlaveMode, return_with_checksum_error, return_with_Tooling_error_healed, False, True) Then
 
 
             Dim OpenedChanneld() As DataRow

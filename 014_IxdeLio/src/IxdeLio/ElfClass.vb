@@ -436,7 +436,6 @@ Partial Public Class ElfClass
                         Dim a2l_Variables_List As New List(Of String)
                         a2l_Variables_List.Clear()
 
-                        asasasad()
 
                         For ii = 0 To UBound(ListaVariabiliElfOriginali, 1)
                             a2l_Variables_List.Add(ListaVariabiliElfOriginali(ii).DaDll.Name & "," & ListaVariabiliElfOriginali(ii).DaDll.moduleName & "," & ListaVariabiliElfOriginali(ii).DaDll.functionName & ",0x" & Hex(ListaVariabiliElfOriginali(ii).DaDll.Address) & "," & ListaVariabiliElfOriginali(ii).DaDll.byteSize & "," & ListaVariabiliElfOriginali(ii).DaDll.flagELFVarType & "," & ListaVariabiliElfOriginali(ii).DaDll.flagStatic)

@@ -6,8 +6,8 @@ Imports CalneZa.CommonModuleAC
 Imports CalneZa.DialogModule
 Imports CalneZa.MessageModule
 Imports CalneZa.ProcessAndWindowModule
-Imports ECTSBUILibraryAC.FormAndControlModule
-Imports ECTSBLibrary2.RegistryUtilityModule
+Imports CalneZa.FormAndControlModule
+Imports CalneZa.RegistryUtilityModule
 Imports DeviceManagement
 
 
@@ -98,7 +98,7 @@ Public Class FrmDeviceList
         DeviceEditor2Exited = False
         Dim Parametri As String = "/EDIT " & IndiceDevice.ToString()
         If extern_debugfile_parameter Then Parametri &= " /DEBUGFILE"
-        extern_DeviceEditor2_Process = ExecProcessLetGoAndReturnProcess(ECTSBLibrary2.Folders.GET_Directory_Installation_ECT("") & "\Bin\IxdeLio2.exe", Parametri)
+        extern_DeviceEditor2_Process = ExecProcessLetGoAndReturnProcess(CalneZa.EvneZa.GET_Directory_Installation_ECT("") & "\Bin\IxdeLio2.exe", Parametri)
         If extern_DeviceEditor2_Process IsNot Nothing Then
             ' Exited is raised only with EnableRaisingEvents set to True.
             extern_DeviceEditor2_Process.EnableRaisingEvents = True
@@ -184,7 +184,7 @@ Public Class FrmDeviceList
         DirectoryIniziale = SharedVars.ECTDevicesXMLClassObj.Carica_SingoloSettaggio(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "LoadNewDevice", "Directory", False)
         ' Strings.Right(".XML", 3) gives "XML" as the extension filter.
         If ApriFile(SharedVars.CurrentForm, FileNames, IxdeLioSharedFunctionsModule.Determina_titolo_filedialog(SharedVars, "OPEN_DEV_TITLE", "STANDARD_OPEN"), "", Strings.Right(".XML", 3), DirectoryIniziale, "", False) Then
-            ECTSBLibrary2.FileModule.Split_FileName_Into_Parts(FileNames(0), FolderName, FileName, Extension)
+            CalneZa.FileModule.dividi_nome_file(FileNames(0), FolderName, FileName, Extension)
             SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "LoadNewDevice", "Directory", FolderName, False, False)
         Else
             ' A cancelled dialog becomes a single empty name, so the check below covers it.
@@ -209,7 +209,7 @@ Public Class FrmDeviceList
                 NomeCompleto = NomeDevice
                 If DeviceDataSet.Tables.Contains("ELFData") Then
                     Dim ElfName As String = ""
-                    If DeviceDataSet.Tables("ELFData").Rows.Count > 0 Then ElfName = ECTSBLibrary2.StringModule.StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName")
+                    If DeviceDataSet.Tables("ELFData").Rows.Count > 0 Then ElfName = CalneZa.StringModule.StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName")
                     ' Example: dataset "abc" with ELF name "main" gives "ABC.MAIN" and the file
                     ' ABC.MAIN.XML in abc's folder. Without an ELF name the case is kept as read.
                     If ElfName <> "" Then NomeCompleto = UCase(NomeDevice & "." & ElfName)
@@ -312,8 +312,8 @@ Public Class FrmDeviceList
 
         Dim ReadElfOK As Boolean = False
         Dim MyxRet As String
-        Dim SvMyBarFormObj As ECTSBUILibraryAC.BarForm
-        SvMyBarFormObj = New ECTSBUILibraryAC.BarForm("")
+        Dim SvMyBarFormObj As CalneZa.BarForm
+        SvMyBarFormObj = New CalneZa.BarForm("")
         SvMyBarFormObj.Show()
         SvMyBarFormObj.MoveMe(0, -250) 'Esce leggermente fuori dallo schermo
         SvMyBarFormObj.Refresh()
@@ -379,9 +379,9 @@ Public Class FrmDeviceList
 
         If CommandLineOptions.ShowDeviceProperties Then
             ' Persisted as the string "True" or "False".
-            ApplicationLevelSettingsObj.SetGeneralSetting("DeviceProperties", New ECTSBLibrary2.JalroTec(Boolean.TrueString))
+            ApplicationLevelSettingsObj.SetGeneralSetting("DeviceProperties", New CalneZa.JalroTec(Boolean.TrueString))
         Else
-            ApplicationLevelSettingsObj.SetGeneralSetting("DeviceProperties", New ECTSBLibrary2.JalroTec(Boolean.FalseString))
+            ApplicationLevelSettingsObj.SetGeneralSetting("DeviceProperties", New CalneZa.JalroTec(Boolean.FalseString))
         End If
         Call DeviceFileOperations.RefreshDeviceList(False, False, True)
         Call SharedVars.ECTDevicesXMLClassObj.IndividuaNelDatabaseIndiceDiRigaDiUltimoDeviceUtilizzato(ListaDeviceSuperGrid)
@@ -408,9 +408,9 @@ Public Class FrmDeviceList
         SharedVars.CommonMenu.Dispose()
         ' Only status 3, which TimerCode sets after handling status 2, sends notification 0 and
         ' moves the status to 4. ShutdownApplication runs in every case.
-        If ApplicationState.GlobalState.MainProgramStatus = 3 Then
+        If ApplicationState.GlobalState.NotifyRequestState = 3 Then
             ApplicationState.GlobalState.NotifyMainMenu(0)
-            ApplicationState.GlobalState.MainProgramStatus = 4
+            ApplicationState.GlobalState.NotifyRequestState = 4
         End If
         DeviceEditorLauncher.StartupModule.ShutdownApplication()
     End Sub
@@ -470,7 +470,7 @@ Public Class FrmDeviceList
         If MainManuModuleIsNOTRunning() Then
             'Do Nothing
         Else
-            ApplicationState.GlobalState.MainProgramStatus = 1
+            ApplicationState.GlobalState.NotifyRequestState = 1
         End If
         ' Runs after the refresh so item visibility matches the row now active.
         VerificaVisibilityValidatore()
@@ -598,7 +598,7 @@ NEWINPUTBOX:
             Dim IsEncryptedFile As Boolean = False
             Dim extern_Crc16_Str As String = ""
             ' The source is read from its path with the multi-device suffix removed.
-            If SharedVars.ECTDevicesXMLClassObj.MyRead_DEVICE_MACRO(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, SharedVars.MyAlterParameter, NewDeviceDataSet, ECTSBLibrary2.ECTDeviceFunctions.CleanMultiDeviceSuffix(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(ActiveDeviceIndex)), ReloadedDevice, ConverSebernonImpConv, IsEncryptedFile, extern_Crc16_Str, False, DeviceIsEncrypted, DeviceIsSuperProtected, False, True) Then
+            If SharedVars.ECTDevicesXMLClassObj.MyRead_DEVICE_MACRO(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, SharedVars.MyAlterParameter, NewDeviceDataSet, SharedVars.ECTDevicesXMLClassObj.CleanMultiDeviceSuffix(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(ActiveDeviceIndex)), ReloadedDevice, ConverSebernonImpConv, IsEncryptedFile, extern_Crc16_Str, False, DeviceIsEncrypted, DeviceIsSuperProtected, False, True) Then
                 ' Renaming the dataset makes the written file carry the new base name. The import
                 ' path also reads DataSetName as the base name.
                 NewDeviceDataSet.DataSetName = NuovoNome
@@ -674,24 +674,24 @@ NEWINPUTBOX:
         '################# Cancello tutte e 4 le possibili estensioni del device *.ddb, *.ebk, *.ebk2, *.mdb ##########################
 
         Dim bMyresult As Boolean
-        bMyresult = File.Exists(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto).Replace(".XML", ".DDB"))
+        bMyresult = File.Exists(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto), ".DDB"))
         If bMyresult Then
-            File.Delete(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto).Replace(".XML", ".DDB"))
+            File.Delete(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto), ".DDB"))
         End If
 
-        bMyresult = File.Exists(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto).Replace(".XML", ".EBK"))
+        bMyresult = File.Exists(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto), ".EBK"))
         If bMyresult Then
-            File.Delete(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto).Replace(".XML", ".EBK"))
+            File.Delete(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto), ".EBK"))
         End If
 
-        bMyresult = File.Exists(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto).Replace(".XML", ".EBK2"))
+        bMyresult = File.Exists(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto), ".EBK2"))
         If bMyresult Then
-            File.Delete(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto).Replace(".XML", ".EBK2"))
+            File.Delete(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto), ".EBK2"))
         End If
 
-        bMyresult = File.Exists(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto).Replace(".XML", ".MDB"))
+        bMyresult = File.Exists(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto), ".MDB"))
         If bMyresult Then
-            File.Delete(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto).Replace(".XML", ".MDB"))
+            File.Delete(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto), ".MDB"))
         End If
 
         'controllo se si tratta di device padre...
@@ -823,14 +823,14 @@ NEWINPUTBOX:
                 Dim Appoggio As Short
                 ' Runs only while the list is visible, so position requests raised while the
                 ' editor runs stay pending until the list is shown again.
-                Appoggio = ApplicationState.GlobalState.MainProgramStatus
+                Appoggio = ApplicationState.GlobalState.NotifyRequestState
                 ' On status 2 the main menu is notified and the status set to 3. Exit Sub leaves
                 ' the remaining flags for the next tick.
                 Select Case Appoggio
                     Case 2
                         'Minimizza
                         ApplicationState.GlobalState.NotifyMainMenu(1)
-                        ApplicationState.GlobalState.MainProgramStatus = 3
+                        ApplicationState.GlobalState.NotifyRequestState = 3
                         Exit Sub
                 End Select
                 ' CeilingFlag is cleared even when nothing is pending. Maximizing needs both flags
@@ -847,8 +847,8 @@ NEWINPUTBOX:
                     ApplicationState.GlobalState.IsBusy = False
                     Call TryTopAlignment(CType(Me, Form), ApplicationState.GlobalState.BusyCounter)
                 End If
-                If ApplicationState.GlobalState.LeftAlignmentPending Then
-                    ApplicationState.GlobalState.LeftAlignmentPending = False
+                If ApplicationState.GlobalState.RestoreFlag Then
+                    ApplicationState.GlobalState.RestoreFlag = False
                     Call TryLeftAlignment(CType(Me, Form), ApplicationState.GlobalState.LoadedCount)
                 End If
                 If ApplicationState.GlobalState.IsDirty Then
@@ -887,8 +887,8 @@ NEWINPUTBOX:
                 End If
             End If
             'Base_RefreshRequest
-            If ApplicationState.GlobalState.RefreshRequested Then
-                ApplicationState.GlobalState.RefreshRequested = False
+            If ApplicationState.GlobalState.ResetMainDeviceRequested Then
+                ApplicationState.GlobalState.ResetMainDeviceRequested = False
                 Call DeviceFileOperations.RefreshDeviceList(True, True, True)
             End If
 
@@ -994,7 +994,7 @@ NEWINPUTBOX:
 
     Public Sub ProteggiDevice_MC_Click(sender As Object, e As EventArgs)
         Dim IndiceDevice As Integer = SharedVars.ECTDevicesXMLClassObj.GetIndiceDeviceCorrente(ListaDeviceSuperGrid)
-        DeviceFileOperations.ProtectDevice(IndiceDevice, "")
+        DeviceFileOperations.SetDevicePassword(IndiceDevice, "")
     End Sub
 
     ''' <summary>
@@ -1013,7 +1013,7 @@ NEWINPUTBOX:
             Dim extern_Crc16_Str As String = ""
             Dim DeviceIsEncrypted As Boolean = False
             Dim DeviceIsSuperProtected As Boolean = False
-            SharedVars.ECTDevicesXMLClassObj.MyRead_DEVICE_MACRO(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, SharedVars.MyAlterParameter, DeviceDataSet, ECTSBLibrary2.ECTDeviceFunctions.CleanMultiDeviceSuffix(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceDevice)), ReloadedDevice, ConverSebernonImpConv, IsEncryptedFile, extern_Crc16_Str, False, DeviceIsEncrypted, DeviceIsSuperProtected, True, True)
+            SharedVars.ECTDevicesXMLClassObj.MyRead_DEVICE_MACRO(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, SharedVars.MyAlterParameter, DeviceDataSet, SharedVars.ECTDevicesXMLClassObj.CleanMultiDeviceSuffix(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceDevice)), ReloadedDevice, ConverSebernonImpConv, IsEncryptedFile, extern_Crc16_Str, False, DeviceIsEncrypted, DeviceIsSuperProtected, True, True)
             DeviceDataSet.Dispose()
             DeviceFileOperations.RefreshDeviceList(False, False, True)
             SharedVars.ECTDevicesXMLClassObj.IndividuaNelDatabaseIndiceDiRigaDiUltimoDeviceUtilizzato(ListaDeviceSuperGrid)
@@ -1028,7 +1028,7 @@ NEWINPUTBOX:
 
     Public Sub RendiCorrenteDevice_MC_Click(sender As Object, e As EventArgs)
         Dim IndiceDevice As Integer = SharedVars.ECTDevicesXMLClassObj.GetIndiceDeviceCorrente(ListaDeviceSuperGrid)
-        DeviceFileOperations.SetCurrentDevice(SharedVars.MyRemotableDatabaseManagementInterfaceObj, IndiceDevice)
+        DeviceFileOperations.ResetMainDeviceAndRefresh(SharedVars.MyRemotableDatabaseManagementInterfaceObj, IndiceDevice)
     End Sub
 
     Private Sub CaricaDevice_Click(sender As Object, e As EventArgs) Handles CaricaDevice.Click
@@ -1147,7 +1147,7 @@ NEWINPUTBOX:
                                 Dim NewDeviceVersion As Boolean = False
                                 SetJalriRiaSettingRegistryValue("IxdeLioNewDeviceVersion", NewDeviceVersion)
                                 DeviceEditor2Exited = False
-                                extern_DeviceEditor2_Process = ExecProcessLetGoAndReturnProcess(ECTSBLibrary2.Folders.GET_Directory_Installation_ECT("") & "\Bin\IxdeLio2.exe", "/EXPORT1252 " & IndiceDevice.ToString())
+                                extern_DeviceEditor2_Process = ExecProcessLetGoAndReturnProcess(CalneZa.EvneZa.GET_Directory_Installation_ECT("") & "\Bin\IxdeLio2.exe", "/EXPORT1252 " & IndiceDevice.ToString())
                                 If extern_DeviceEditor2_Process IsNot Nothing Then
                                     extern_DeviceEditor2_Process.EnableRaisingEvents = True
                                     AddHandler extern_DeviceEditor2_Process.Exited, AddressOf DeviceEditor2_Exited

@@ -1,5 +1,5 @@
-Imports ECTSBUILibraryAC.FormAndControlModule
-Imports ECTSBLibrary2.RegistryUtilityModule
+Imports CalneZa.FormAndControlModule
+Imports CalneZa.RegistryUtilityModule
 Namespace IxdeLio
 ''' <summary>
 ''' Options dialog that edits local copies of three shared flags. The copies go back to SharedVars
@@ -19,9 +19,9 @@ Public Class FrmOptions
         SharedVars.extern_INCACompatibilityFlag = bINCACompatibility
 
         If SharedVars.extern_INCACompatibilityFlag = True Then
-            ApplicationLevelSettingsObj.SetGeneralSetting("INCACompatibility", New ECTSBLibrary2.JalroTec(Boolean.TrueString))
+            ApplicationLevelSettingsObj.SetGeneralSetting("INCACompatibility", New CalneZa.JalroTec(Boolean.TrueString))
         Else
-            ApplicationLevelSettingsObj.SetGeneralSetting("INCACompatibility", New ECTSBLibrary2.JalroTec(Boolean.FalseString))
+            ApplicationLevelSettingsObj.SetGeneralSetting("INCACompatibility", New CalneZa.JalroTec(Boolean.FalseString))
         End If
 
         SharedVars.extern_XMLBeautyMirrorEnable = bUseXMLMirrorBeauty
@@ -36,9 +36,9 @@ Public Class FrmOptions
         End Try
         SharedVars.extern_CheckELFDateEnable = CheckELFDateEnable
         If SharedVars.extern_CheckELFDateEnable = True Then
-            ApplicationLevelSettingsObj.SetGeneralSetting("CheckELFDate", New ECTSBLibrary2.JalroTec(Boolean.TrueString))
+            ApplicationLevelSettingsObj.SetGeneralSetting("CheckELFDate", New CalneZa.JalroTec(Boolean.TrueString))
         Else
-            ApplicationLevelSettingsObj.SetGeneralSetting("CheckELFDate", New ECTSBLibrary2.JalroTec(Boolean.FalseString))
+            ApplicationLevelSettingsObj.SetGeneralSetting("CheckELFDate", New CalneZa.JalroTec(Boolean.FalseString))
         End If
 
         DialogResult = System.Windows.Forms.DialogResult.OK

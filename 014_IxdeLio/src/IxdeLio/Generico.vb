@@ -1,7 +1,6 @@
 Imports System.IO
 Imports DorroLio
-Imports ECTSBUILibraryAC
-Imports ECTSBUILibraryAC.FormAndControlModule
+Imports CalneZa.FormAndControlModule
 Imports CalneZa
 Imports RemoteDeviceManagementStartStop
 Imports Remotable32AgentStartStop
@@ -18,7 +17,7 @@ Public Module Generico
     Public extern_debugfile_parameter As Boolean
 
     Public mWindowMessagingClass As ClsWindowMessaging
-    Public CommonAboutBox As ECTSBUILibraryAC.AboutBox
+    Public CommonAboutBox As CalneZa.AboutBox
     Public ApplicationLevelSettingsObj As CalneZa.ECTGPSettings
     Public MyRemoteDatabaseManagementStartStopObj As RemoteDeviceManagementStartStopClass
     Public MyRemote32AgentStartStopObj As GallaNor.RemotableCOMMStartStopClass
@@ -55,7 +54,7 @@ Public Module Generico
         'Legge da registro quale linguaccia usare
         If numero_lingua_data = (-1) Then
             Try
-                SharedVars.extern_Selected_Language = CShort(ECTSBLibrary2.RegistryUtilityModule.GetJalriRiaSettingRegistryValue(False, "Default Language", 0))
+                SharedVars.extern_Selected_Language = CShort(CalneZa.RegistryUtilityModule.GetJalriRiaSettingRegistryValue(False, "Default Language", 0))
             Catch
                 SharedVars.extern_Selected_Language = 0
             End Try
@@ -82,44 +81,44 @@ Public Module Generico
 
         'Vedo se è già impostato da registro un utente se no imposto DEFAULT
         Try
-            stringa = ECTSBLibrary2.RegistryUtilityModule.GetJalriRiaSettingRegistryValue(False, "UserName", "DEFAULT")
+            stringa = CalneZa.RegistryUtilityModule.GetJalriRiaSettingRegistryValue(False, "UserName", "DEFAULT")
         Catch
             stringa = "DEFAULT"
             ' Writing DEFAULT here means the next start reads a stored value.
-            ECTSBLibrary2.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("UserName", stringa)
+            CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("UserName", stringa)
         End Try
-        percorso_specifico = ECTSBLibrary2.Folders.GET_Directory_Data_ECT("") & "\USER\" & stringa & ".USR"
+        percorso_specifico = CalneZa.EvneZa.GET_Directory_Data_ECT("") & "\USER\" & stringa & ".USR"
 
         ' A stored name is kept only when its .USR folder already exists.
         If stringa <> "" And IO.Directory.Exists(percorso_specifico) Then
             SharedVars.extern_UserName = stringa
             CorreggiUserName(SharedVars.extern_UserName)
-            ECTSBLibrary2.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("UserName", SharedVars.extern_UserName)
+            CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("UserName", SharedVars.extern_UserName)
         Else
             ' First run with no USER folder creates it together with DEFAULT.USR.
-            If Not IO.Directory.Exists(ECTSBLibrary2.Folders.GET_Directory_Data_ECT("") & "\USER\") Then
+            If Not IO.Directory.Exists(CalneZa.EvneZa.GET_Directory_Data_ECT("") & "\USER\") Then
                 'crea cartella
-                IO.Directory.CreateDirectory(ECTSBLibrary2.Folders.GET_Directory_Data_ECT("") & "\USER\")
-                IO.Directory.CreateDirectory(ECTSBLibrary2.Folders.GET_Directory_Data_ECT("") & "\USER\" & "DEFAULT.USR")
+                IO.Directory.CreateDirectory(CalneZa.EvneZa.GET_Directory_Data_ECT("") & "\USER\")
+                IO.Directory.CreateDirectory(CalneZa.EvneZa.GET_Directory_Data_ECT("") & "\USER\" & "DEFAULT.USR")
                 SharedVars.extern_UserName = "DEFAULT"
                 CorreggiUserName(SharedVars.extern_UserName)
-                ECTSBLibrary2.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("UserName", SharedVars.extern_UserName)
+                CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("UserName", SharedVars.extern_UserName)
             Else
-                If Not IO.Directory.Exists(ECTSBLibrary2.Folders.GET_Directory_Data_ECT("") & "\USER\" & "\*.USR") Then
+                If IO.Directory.GetDirectories(CalneZa.EvneZa.GET_Directory_Data_ECT("") & "\USER\", "*.USR").Length = 0 Then
                     'comunque non esiste il DEFAULT che leggo da regisrtro lo creo
-                    If Not IO.Directory.Exists(ECTSBLibrary2.Folders.GET_Directory_Data_ECT("") & "\USER\" & "DEFAULT.USR") Then
-                        IO.Directory.CreateDirectory(ECTSBLibrary2.Folders.GET_Directory_Data_ECT("") & "\USER\" & "DEFAULT.USR")
+                    If Not IO.Directory.Exists(CalneZa.EvneZa.GET_Directory_Data_ECT("") & "\USER\" & "DEFAULT.USR") Then
+                        IO.Directory.CreateDirectory(CalneZa.EvneZa.GET_Directory_Data_ECT("") & "\USER\" & "DEFAULT.USR")
                     End If
                     SharedVars.extern_UserName = "DEFAULT.USR"
                     CorreggiUserName(SharedVars.extern_UserName)
-                    ECTSBLibrary2.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("UserName", SharedVars.extern_UserName)
+                    CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("UserName", SharedVars.extern_UserName)
                 Else
                     ' Dir returns the first matching directory name, upper-cased, and that becomes
                     ' the user name.
-                    stringa = UCase(Dir(ECTSBLibrary2.Folders.GET_Directory_Data_ECT("") & "\USER\" & "\*.USR", FileAttribute.Directory))
+                    stringa = UCase(Dir(CalneZa.EvneZa.GET_Directory_Data_ECT("") & "\USER\" & "\*.USR", FileAttribute.Directory))
                     SharedVars.extern_UserName = stringa
                     CorreggiUserName(SharedVars.extern_UserName)
-                    ECTSBLibrary2.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("UserName", SharedVars.extern_UserName)
+                    CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("UserName", SharedVars.extern_UserName)
                 End If
             End If
         End If

@@ -8,7 +8,7 @@ Namespace My
         Private Sub MyApplication_Startup(ByVal sender As Object, ByVal e As StartupEventArgs) Handles Me.Startup
             ' End stops the process at once, with no main form, if the database service check
             ' fails.
-            If Not ECTSBLibrary2.System.CheckECTDbServiceMain("ECT", Path.Combine(ECTSBLibrary2.Folders.GET_Directory_Installation_ECT(""), "Bin")) Then End
+            If Not CalneZa.ProcessAndWindowModule.CheckECTDbServiceMain("ECT", Path.Combine(CalneZa.EvneZa.GET_Directory_Installation_ECT(""), "Bin")) Then End
             Dim moduleName As String = Process.GetCurrentProcess().MainModule.ModuleName
             Dim processName As String = Path.GetFileNameWithoutExtension(moduleName)
             ' The application's own single-instance setting is off, so this count is the guard.
@@ -204,7 +204,7 @@ Namespace My
                 ' turns on slave mode. A protection password by itself does not. This must run
                 ' before the flag is read further down.
                 If CommandLineOptions.Asap2ExportDeviceFileName <> "" And CommandLineOptions.Asap2ExportIniFile <> "" And CommandLineOptions.Asap2ExportOutputFile <> "" Or CommandLineOptions.AddDescriptorTarget <> "" Or CommandLineOptions.CreateFileName <> "" Or CommandLineOptions.ValidateFileName <> "" Or (CommandLineOptions.PasswordProtectFile <> "" Or CommandLineOptions.UnprotectFile <> "") Then IxdeLio.Generico.SharedVars.SlaveMode = True
-                IxdeLio.Generico.CommonAboutBox = New ECTSBUILibraryAC.AboutBox(My.Application.Info)
+                IxdeLio.Generico.CommonAboutBox = New CalneZa.AboutBox(My.Application.Info)
                 My.Settings.Upgrade()
                 IxdeLio.Generico.ApplicationLevelSettingsObj = New CalneZa.ECTGPSettings(Environment.SpecialFolder.ApplicationData, My.Application.Info.AssemblyName)
                 isSilent = False
@@ -213,7 +213,7 @@ Namespace My
                 If Not DorroLio.ECTDatabaseServerCode.SearchForDatabaseServerAndSetALocalOneIfMissing(True, isSilent, IxdeLio.Generico.MyRemoteDatabaseManagementStartStopObj, IxdeLio.Generico.SharedVars.MyRemotableDatabaseManagementInterfaceObj) Then End
                 IxdeLio.Generico.SharedVars.MyRemotableDatabaseManagementInterfaceObj.ClearDatasetDictionary()
                 GallaNor.ECT32AgentLibrary.Inizializzazione32AgentRemoting(IxdeLio.Generico.MyRemote32AgentStartStopObj, IxdeLio.Generico.SharedVars.MyRemotable32AgentInterfaceObj)
-                IxdeLio.Generico.SharedVars.ECTDevicesXMLClassObj = New DorroLio.ECTDevicesXMLClass()
+                IxdeLio.Generico.SharedVars.ECTDevicesXMLClassObj = New DorroLio.EvmeLor()
                 ' Set right after construction so that, in slave mode, settings writes are off
                 ' before any device work starts.
                 If IxdeLio.Generico.SharedVars.SlaveMode Then IxdeLio.Generico.SharedVars.ECTDevicesXMLClassObj.DisableSettingWriteProperty = True
