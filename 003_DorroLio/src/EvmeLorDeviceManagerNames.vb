@@ -104,7 +104,8 @@ Partial Public Class EvmeLor
         panel.Columns.Clear()
         panel.Columns.Add(New GridColumn("DeviceIndexColumn") With {.Visible = False})
         For Each name As String In columns
-            panel.Columns.Add(New GridColumn(name) With {.HeaderText = GetMenuItem(CommonMenu, "DeviceList", LinguaSel, name, name)})
+            Dim header As String = GetMenuItem(CommonMenu, "DeviceList", LinguaSel, name)
+            panel.Columns.Add(New GridColumn(name) With {.HeaderText = If(header = "", name.Replace("Column", ""), header)})
         Next
         Dim devices As DataTable = DevicesDataSet.Tables("Devices")
         For i As Integer = 0 To devices.Rows.Count - 1

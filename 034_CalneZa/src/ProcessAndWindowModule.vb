@@ -108,7 +108,7 @@ Public Module ProcessAndWindowModule
             Case "ELVENO_ECTDN_DISPLAY_MSG_MANAGER"
                 Return "MelriZa"
             Case "ELVENO_ECTDN_DEVICEEDITOR_MSG_MANAGER"
-                Return "IxdeLio"
+                Return "IxdeLio2"
             Case "ELVENO_ECTDN_PROGRAMMER_MSG_MANAGER"
                 Return "ZenteVex"
             Case "ELVENO_ECTDN_CHARTINGTOOL_MSG_MANAGER"

@@ -1,7 +1,8 @@
 /* Stand-in for EFILibCrypt.dll: files written encrypted and read back decrypted. Built as
- * Bin/EFILibCrypt.dll. A file is "EFC1", the data length (4 bytes, least significant first) and
- * the data XORed with a stream drawn from the key given to setKey (0 until then). Results: 0 done,
- * 1 file not opened, 2 not a file of this kind, 3 buffer too small. */
+ * Bin/EFILibCrypt.dll. A file is the header "ENCRYPTED by EFILibCrypt.dll" (which the device
+ * readers look for), the data length (4 bytes, least significant first) and the data XORed with a
+ * stream drawn from the key given to setKey (0 until then); a file without the header is read as
+ * it is. Results: 0 done, 1 file not opened, 3 buffer too small. */
 #include <stdio.h>
 #include <stdlib.h>
 #include <string.h>
@@ -22,20 +23,30 @@ static void crypt_data(unsigned char *data, unsigned int size) {
     }
 }
 
-static int read_header(FILE *f, unsigned int *size) {
-    unsigned char h[8];
-    if (fread(h, 1, 8, f) != 8 || memcmp(h, "EFC1", 4) != 0) return 2;
-    *size = h[4] | (h[5] << 8) | (h[6] << 16) | ((unsigned int)h[7] << 24);
+#define HEADER "ENCRYPTED by EFILibCrypt.dll"
+#define HEADER_LENGTH 28
+
+/* The data's length; *plain tells a file without the header, read from its start. */
+static int read_header(FILE *f, unsigned int *size, int *plain) {
+    unsigned char h[HEADER_LENGTH + 4];
+    *plain = fread(h, 1, sizeof h, f) != sizeof h || memcmp(h, HEADER, HEADER_LENGTH) != 0;
+    if (*plain) {
+        fseek(f, 0, SEEK_END);
+        *size = (unsigned int)ftell(f);
+        fseek(f, 0, SEEK_SET);
+    } else {
+        *size = h[HEADER_LENGTH] | (h[HEADER_LENGTH + 1] << 8) | (h[HEADER_LENGTH + 2] << 16) | ((unsigned int)h[HEADER_LENGTH + 3] << 24);
+    }
     return 0;
 }
 
 int getReadFileBufferSize(const char *filename, unsigned int *size) {
     char p[4096];
     FILE *f = fopen(unix_path(filename, p, sizeof p), "rb");
-    int r;
+    int r, plain;
     *size = 0;
     if (!f) return 1;
-    r = read_header(f, size);
+    r = read_header(f, size, &plain);
     fclose(f);
     return r;
 }
@@ -44,28 +55,30 @@ int readFile(const char *filename, unsigned char *buffer, unsigned int *size) {
     unsigned int n;
     char p[4096];
     FILE *f = fopen(unix_path(filename, p, sizeof p), "rb");
-    int r;
+    int r, plain;
     if (!f) return 1;
-    r = read_header(f, &n);
+    r = read_header(f, &n, &plain);
     if (!r && n > *size) r = 3;
-    if (!r && fread(buffer, 1, n, f) != n) r = 2;
+    if (!r && fread(buffer, 1, n, f) != n) r = 1;
     fclose(f);
     if (r) return r;
-    crypt_data(buffer, n);
+    if (!plain) crypt_data(buffer, n);
     *size = n;
     return 0;
 }
 
 int writeFile(const char *filename, const unsigned char *buffer, unsigned int size) {
-    unsigned char h[8] = {'E', 'F', 'C', '1', size & 0xFF, (size >> 8) & 0xFF, (size >> 16) & 0xFF, size >> 24};
+    unsigned char h[HEADER_LENGTH + 4] = HEADER;
     unsigned char *data = malloc(size ? size : 1);
     char p[4096];
     FILE *f = fopen(unix_path(filename, p, sizeof p), "wb");
     int ok;
     if (!f || !data) { if (f) fclose(f); free(data); return 1; }
+    h[HEADER_LENGTH] = size & 0xFF; h[HEADER_LENGTH + 1] = (size >> 8) & 0xFF;
+    h[HEADER_LENGTH + 2] = (size >> 16) & 0xFF; h[HEADER_LENGTH + 3] = size >> 24;
     memcpy(data, buffer, size);
     crypt_data(data, size);
-    ok = fwrite(h, 1, 8, f) == 8 && fwrite(data, 1, size, f) == size;
+    ok = fwrite(h, 1, sizeof h, f) == sizeof h && fwrite(data, 1, size, f) == size;
     free(data);
     return (fclose(f) == 0 && ok) ? 0 : 1;
 }

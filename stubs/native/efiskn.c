@@ -11,3 +11,11 @@ void crc16(const unsigned char *buffer, int length, unsigned char *crc_b1, unsig
     *crc_b1 = crc >> 8;
     *crc_b2 = crc & 0xFF;
 }
+
+/* The key EFILibCrypt's setKey takes for the seed its getSeed gave (protected device files): the
+ * stand-in library draws its stream from the key alone, and its files are read back by any
+ * process, so the key is the same, 0, whatever the seed. */
+unsigned int sAkA(unsigned int seed) {
+    (void)seed;
+    return 0;
+}

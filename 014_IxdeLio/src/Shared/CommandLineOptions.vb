@@ -6,7 +6,7 @@ Namespace Light_ECTDN
     ''' </summary>
     Public Module CommandLineOptions
         ''' <summary>Exit code of a second copy of the program.</summary>
-        Public Const AlreadyRunningExitCode As Integer = 1
+        Public Const AlreadyRunningExitCode As Integer = -1
         Public ValidateFileName As String = ""
         Public ValidateSecondFileName As String = ""
         Public CreateFileName As String = ""

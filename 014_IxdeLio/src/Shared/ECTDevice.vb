@@ -144,9 +144,8 @@ Namespace DorroLio
                     End If
                     If Not names.Add(name) Then faults.Add(tableName & ": " & name & " twice")
                     If table.Columns.Contains("Address") Then
-                        Dim address As ULong
-                        Dim elfName As String = ""
-                        If Not GetOfflineAddressFromContent(False, CalneZa.StringModule.StringaNonNull(row, "Address"), elfName, address) Then faults.Add(tableName & ": " & name & " address")
+                        Dim address As String = CalneZa.StringModule.StringaNonNull(row, "Address")
+                        If Not (CalneZa.StringModule.ValidEsa0x(address) OrElse IsNumeric(address)) Then faults.Add(tableName & ": " & name & " address")
                     End If
                     For Each scalingColumn As String In {"Channel_ScalingID", "Var_ScalingID"}
                         If table.Columns.Contains(scalingColumn) AndAlso CalneZa.StringModule.StringaNonNull(row, scalingColumn) <> "" Then

@@ -1,0 +1,128 @@
+Imports System.IO
+Imports CalneZa
+Imports DorroLio
+Imports Xunit
+
+' The device manager (014, IxdeLio.exe): its command line run as a user runs it, in a data folder
+' made like the README's (the shipped data, registry Path ".", the folder current); then the
+' device classes it runs through, in this process.
+Public Class IxdeLioData
+    Implements IDisposable
+
+    Public ReadOnly DataDir As String = Path.Combine(Path.GetTempPath(), "ect-ixd-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly oldDir As String = Environment.CurrentDirectory
+    Private ReadOnly oldPath As Object = RegistryUtilityModule.GetJalriRiaSettingRegistryValue("Path", Nothing)
+    Private Shared ReadOnly Root As String = Path.GetFullPath(Path.Combine(AppContext.BaseDirectory, "..", "..", ".."))
+
+    Public Sub New()
+        Dim source As String = Path.Combine(Root, "011_DeviceAssignment", "data")
+        ' User and templates are links to USER and Templates: they are made again, not copied.
+        Dim links As String() = {Path.Combine(source, "User"), Path.Combine(source, "templates")}
+        For Each dir As String In Directory.GetDirectories(source, "*", SearchOption.AllDirectories)
+            If Not links.Any(Function(l) dir.StartsWith(l)) Then Directory.CreateDirectory(dir.Replace(source, DataDir))
+        Next
+        For Each file As String In Directory.GetFiles(source, "*", SearchOption.AllDirectories)
+            If Not links.Any(Function(l) file.StartsWith(l)) Then System.IO.File.Copy(file, file.Replace(source, DataDir))
+        Next
+        Process.Start("ln", "-s USER """ & Path.Combine(DataDir, "User") & """").WaitForExit()
+        Process.Start("ln", "-s Templates """ & Path.Combine(DataDir, "templates") & """").WaitForExit()
+        Process.Start("ln", "-s """ & Path.Combine(Root, "Bin") & """ """ & Path.Combine(DataDir, "Bin") & """").WaitForExit()
+        Environment.CurrentDirectory = DataDir
+        RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", ".")
+    End Sub
+
+    ''' <summary>Runs Bin/IxdeLio.exe with args in the data folder and returns its exit code.</summary>
+    Public Function Run(ByVal args As String) As Integer
+        Dim start As New ProcessStartInfo("mono", """" & Path.Combine(Root, "Bin", "IxdeLio.exe") & """ " & args) With {.WorkingDirectory = DataDir, .UseShellExecute = False}
+        start.EnvironmentVariables("MONO_IOMAP") = "all"
+        Using program As Process = Process.Start(start)
+            If Not program.WaitForExit(120000) Then program.Kill()
+            Assert.True(program.HasExited)
+            Return program.ExitCode
+        End Using
+    End Function
+
+    Public Function DeviceFile(ByVal name As String) As String
+        Return Path.Combine(DataDir, "DEVICE", name & ".DEV", name & ".XML")
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Environment.CurrentDirectory = oldDir
+        If oldPath IsNot Nothing Then RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", oldPath)
+        Directory.Delete(DataDir, True)
+    End Sub
+End Class
+
+Public Class IxdeLioTests
+    Implements IClassFixture(Of IxdeLioData)
+
+    Private ReadOnly data As IxdeLioData
+
+    Public Sub New(ByVal data As IxdeLioData)
+        Me.data = data
+    End Sub
+
+    <Fact>
+    Public Sub ADeviceIsCreatedFromTheTemplateValidatedAndExportedFromTheCommandLine()
+        Assert.Equal(0, data.Run("/CREATE ENGINE 5"))
+        Dim device As New DataSet
+        device.ReadXml(data.DeviceFile("ENGINE"))
+        ' The CAN identifier is the address times 8; the new device is validated at once.
+        Assert.Equal("0x28", device.Tables("CAN_Id").Rows(0)("ToEcu_App_CAN_Id"))
+        Assert.True(CBool(device.Tables("ValidationResult").Rows(0)("OverallValidationResult")))
+        ' An existing device is not made again: one failure.
+        Assert.Equal(1, data.Run("/CREATE ENGINE 5"))
+        Assert.Equal(0, data.Run("/VALIDATE DEVICE/ENGINE.DEV/ENGINE.XML"))
+        Assert.Equal(0, data.Run("/ASAP2EXPORT_DEVICEFILENAME ENGINE /ASAP2EXPORT_INIFILE Templates/a2lgen.ini /ASAP2EXPORT_OUTPUTFILE ENGINE.a2l"))
+        Assert.Contains("/begin PROJECT ENGINE", File.ReadAllText(Path.Combine(data.DataDir, "ENGINE.a2l")))
+        ' A device the list doesn't hold gives the export's code.
+        ' (Its low byte: the exit code Linux keeps.)
+        Assert.Equal(1001 And &HFF, data.Run("/ASAP2EXPORT_DEVICEFILENAME NONE /ASAP2EXPORT_INIFILE Templates/a2lgen.ini /ASAP2EXPORT_OUTPUTFILE NONE.a2l"))
+    End Sub
+
+    <Fact>
+    Public Sub APasswordProtectsTheDeviceFile()
+        Assert.Equal(0, data.Run("/CREATE GEARBOX 6"))
+        Assert.Equal(0, data.Run("/PASSWORDPROTECT DEVICE/GEARBOX.DEV/GEARBOX.XML /PROTECTIONPASSWORD secret"))
+        Assert.StartsWith("ENCRYPTED by EFILibCrypt.dll", File.ReadAllText(data.DeviceFile("GEARBOX")))
+        ' The device list marks it protected with a password.
+        Dim list As New DataSet
+        list.ReadXml(Path.Combine(data.DataDir, "DEVICE", "Devices.xml"))
+        Dim gearbox As DataRow = list.Tables("Devices").Select("DeviceName = 'GEARBOX'")(0)
+        Assert.True(CBool(gearbox("Encrypted")) And CBool(gearbox("CP")))
+    End Sub
+
+    <Fact>
+    Public Sub AVariableOnAScalingOrGroupTheDeviceLacksFailsValidation()
+        Assert.Equal(0, data.Run("/CREATE PUMP 7"))
+        Dim device As New DataSet
+        device.ReadXml(data.DeviceFile("PUMP"), XmlReadMode.ReadSchema)
+        device.Tables("Channels").Rows.Add(device.Tables("Channels").NewRow())
+        device.Tables("Channels").Rows(0)("FactoryName") = "RPM"
+        device.Tables("Channels").Rows(0)("Address") = "0x1000"
+        device.Tables("Channels").Rows(0)("Channel_ScalingID") = "IDENTITY"
+        device.WriteXml(data.DeviceFile("PUMP"), XmlWriteMode.WriteSchema)
+        Dim vars As New IxdeLioSharedVariablesClass With {.SlaveMode = True, .ECTDevicesXMLClassObj = New EvmeLor,
+            .MyRemotableDatabaseManagementInterfaceObj = New RemoteDeviceManagementTypeLib.RemoteDeviceManagementTypeLibClass()}
+        vars.ECTDevicesXMLClassObj.LoadDeviceListDataTableFromFileAndAddMultiDevice(vars.MyRemotableDatabaseManagementInterfaceObj, Nothing, vars.MyAlterParameter, "test", False, False, False)
+        Dim index As Integer = vars.ECTDevicesXMLClassObj.GetDevice_DeviceIndex_FromDeviceIDInAnyForm("PUMP")
+        Dim elf As IxdeLio.ElfClass = Nothing
+        Using pump As New ECTDevice(vars, False, index)
+            Assert.True(pump.Loaded)
+            Assert.True(ECTDeviceValidationModule.SimpleDatabaseValidation(vars, pump, elf, False, False, False))
+            pump.DeviceDataSet.Tables("Channels").Rows(0)("Channel_ScalingID") = "NONE"
+            Assert.False(ECTDeviceValidationModule.SimpleDatabaseValidation(vars, pump, elf, False, False, False))
+            pump.DeviceDataSet.Tables("Channels").Rows(0)("Channel_ScalingID") = "IDENTITY"
+            pump.DeviceDataSet.Tables("Channels").Rows(0)("GroupID") = "NONE"
+            Assert.False(ECTDeviceValidationModule.SimpleDatabaseValidation(vars, pump, elf, False, False, False))
+            pump.DeviceDataSet.Tables("Channels").Rows(0)("GroupID") = DBNull.Value
+            pump.DeviceDataSet.Tables("Channels").Rows(0)("Address") = "nowhere"
+            Assert.False(ECTDeviceValidationModule.SimpleDatabaseValidation(vars, pump, elf, False, False, False))
+        End Using
+        ' The last result is the one the device file keeps.
+        device = New DataSet
+        device.ReadXml(data.DeviceFile("PUMP"))
+        Assert.False(CBool(device.Tables("ValidationResult").Rows(0)("OverallValidationResult")))
+    End Sub
+
+End Class
