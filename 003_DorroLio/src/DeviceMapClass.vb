@@ -165,4 +165,9 @@ Public Class DeviceMapClass
         Return c
     End Function
 End Class
+
+''' <summary>Where a device's static table is read (DeviceMapClass.StRequestedLocation): the tools ask for local data, 0.</summary>
+Public Enum StLocationEnum
+    ST_LOCAL_DATA = 0
+End Enum
 End Namespace

@@ -51,6 +51,7 @@ Public Module ECTConst
         TYPE_SPECIAL_INDEXED = 2
         SCOAddress = 2
         ADDRESS_STATIC_TABLE = 2
+        _api_Type_RealIndirect = 2
         At_Static_Table = 2
         StaticTable = 2
         Static_Table = 2
@@ -88,7 +89,6 @@ Public Module ECTConst
         SourceDeviceAndFunction = 10
         AddressMicroWareUser = 11
         SlowEnum = 12
-        _api_Type_RealIndirect = 13
         datasheet_address_type = 14
         eCT_CalibrationItem = 15
         BSEGxOFFS = 16

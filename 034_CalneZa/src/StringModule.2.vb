@@ -12,4 +12,9 @@ Partial Public Module StringModule
         Return New String(vbTab(0), quante)
     End Function
 
+    ''' <summary>An address in hex with two digits for each of its NByte bytes, e.g. (&amp;H1A, 4) gives "0000001A".</summary>
+    Public Function FixedSizeAddressHex(ByVal indirizzo As ULong, ByVal NByte As Integer) As String
+        Return Hex(indirizzo).PadLeft(NByte * 2, "0"c)
+    End Function
+
 End Module

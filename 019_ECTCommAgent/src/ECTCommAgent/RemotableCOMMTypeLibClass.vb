@@ -167,7 +167,7 @@ Namespace ECTCommAgent
 
                 dev1.EcuInfo = EcuInfo
 
-                dev1.NewKernel = True      'per compatibilità, se non è presente il kernel questi campi sono comunque significativi
+                dev1.NewKernel = NewKernel
 
                 dev1.App_Extended_CAN_Id_Flag = App_Extended_CAN_Id_Flag
                 dev1.Kernel_Extended_CAN_Id_Flag = Kernel_Extended_CAN_Id_Flag

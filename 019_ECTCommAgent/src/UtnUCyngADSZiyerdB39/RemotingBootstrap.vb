@@ -17,6 +17,19 @@ Friend Module RemotingBootstrap
     Dim confRunning As Boolean
 
     ''' <summary>
+    ''' The agent's start: serves RemotableCOMMTypeLibClass to the tools at
+    ''' ipc://EFIECTCOMMIPCPort/EFIECTCOMMServer, then watches their windows.
+    ''' </summary>
+    Public Sub Main()
+        Dim props As IDictionary = New Hashtable()
+        props("portName") = "EFIECTCOMMIPCPort"
+        props("name") = "EFIECTCOMMServer"
+        ChannelServices.RegisterChannel(New Ipc.IpcChannel(props, New BinaryClientFormatterSinkProvider(), New BinaryServerFormatterSinkProvider()), False)
+        RemotingConfiguration.RegisterWellKnownServiceType(GetType(ECTCommAgent.RemotableCOMMTypeLibClass), "EFIECTCOMMServer", WellKnownObjectMode.Singleton)
+        RunWatchdog()
+    End Sub
+
+    ''' <summary>
     ''' Starts remoting, then keeps the process alive while a companion tool window exists.
     ''' confRunning is never cleared here, so the loop ends only when a check finds no window.
     ''' </summary>

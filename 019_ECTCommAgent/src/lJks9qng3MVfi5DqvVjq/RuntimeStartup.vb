@@ -1,0 +1,13 @@
+Namespace lJks9qng3MVfi5DqvVjq
+
+    ''' <summary>
+    ''' The start-of-run hook that RunWatchdog calls first; the agent needs nothing prepared before its
+    ''' remoting starts.
+    ''' </summary>
+    Friend Module RuntimeStartup
+
+        Public Sub e17ngoiQcjL()
+        End Sub
+
+    End Module
+End Namespace
