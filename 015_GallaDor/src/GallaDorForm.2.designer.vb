@@ -25,23 +25,23 @@ Partial Class GallaDorForm
     Friend WithEvents RedoToolStripMenuItem As ToolStripMenuItem
     Public WithEvents TablesMenu As ToolStripMenuItem
     Public WithEvents AddTableMenu As ToolStripMenuItem
-    Public WithEvents EFIXdbRenameTableMenu As ToolStripMenuItem
-    Public WithEvents EFIXdbRemoveTableMenu As ToolStripMenuItem
+    Public WithEvents ELVENOXdbRenameTableMenu As ToolStripMenuItem
+    Public WithEvents ELVENOXdbRemoveTableMenu As ToolStripMenuItem
     Public WithEvents FieldsMenu As ToolStripMenuItem
-    Public WithEvents EFIXdbMainMenuAddFieldMenu As ToolStripMenuItem
-    Public WithEvents EFIXdbMainMenuRenameFieldMenu As ToolStripMenuItem
-    Public WithEvents EFIXdbMainMenuRemoveFieldMenu As ToolStripMenuItem
+    Public WithEvents ELVENOXdbMainMenuAddFieldMenu As ToolStripMenuItem
+    Public WithEvents ELVENOXdbMainMenuRenameFieldMenu As ToolStripMenuItem
+    Public WithEvents ELVENOXdbMainMenuRemoveFieldMenu As ToolStripMenuItem
     Public WithEvents RecordMenu As ToolStripMenuItem
-    Friend WithEvents EFIXdbMainMenuAddRecordMenu As ToolStripMenuItem
-    Public WithEvents EFIXdbMainMenuRemoveRecord As ToolStripMenuItem
+    Friend WithEvents ELVENOXdbMainMenuAddRecordMenu As ToolStripMenuItem
+    Public WithEvents ELVENOXdbMainMenuRemoveRecord As ToolStripMenuItem
     Public WithEvents ColumnSizeAdjust As ToolStripMenuItem
     Friend WithEvents ToolStripMenuItem2 As ToolStripMenuItem
     Friend WithEvents ChangeParolaMenuItem As ToolStripMenuItem
     Public WithEvents ClonePOP As ToolStripMenuItem
-    Public WithEvents EFIXdbRenameTablePOP As ToolStripMenuItem
-    Public WithEvents EFIXdbRemoveTablePOP As ToolStripMenuItem
+    Public WithEvents ELVENOXdbRenameTablePOP As ToolStripMenuItem
+    Public WithEvents ELVENOXdbRemoveTablePOP As ToolStripMenuItem
     Public WithEvents popmenuTableList As ContextMenuStrip
     Public WithEvents popmenuGrid As ContextMenuStrip
-    Public WithEvents EFIXdbPOPCloneTableSize As ToolStripMenuItem
-    Public WithEvents EFIXdbPOPCloneSelectedArea As ToolStripMenuItem
+    Public WithEvents ELVENOXdbPOPCloneTableSize As ToolStripMenuItem
+    Public WithEvents ELVENOXdbPOPCloneSelectedArea As ToolStripMenuItem
 End Class

@@ -39,7 +39,7 @@ Partial Public Class GallaDorForm
 
     End Function
 
-    Private Sub InitializeForm(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ControlEventArgs)
+    Private Sub InitializeForm(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ControlEventArgs) Handles MyBase.ControlAdded
         With CreateGraphics()
             ' 96 DPI is the 100% baseline. At 120 DPI the factor is 1.25, giving 20, 22 (22.5
             ' rounds to even) and 25.
@@ -69,7 +69,7 @@ Partial Public Class GallaDorForm
     End Sub
 
 
-    Private Sub OpenDatabaseFile(path As String)
+    Private Sub OpenDatabaseFile(path As String) Handles MruList.OpenFile
         ' This stays True while the load-complete handlers run, and it is cleared after both
         ' success and cancellation.
         AperturaDatabase_in_corso = True
@@ -98,11 +98,11 @@ Partial Public Class GallaDorForm
         RaiseEvent Generale_Clickka()
     End Sub
 
-    Private Sub HandleGeneralClickSecond(ByVal sender As Object, ByVal e As EventArgs) Handles TLP.Click
+    Private Sub HandleGeneralClickSecond(ByVal sender As Object, ByVal e As EventArgs) Handles LayoutPanel.Click
         RaiseEvent Generale_Clickka()
     End Sub
 
-    Private Sub HandleGeneralClickThird(ByVal sender As Object, ByVal e As EventArgs) Handles IDtb.Click
+    Private Sub HandleGeneralClickThird(ByVal sender As Object, ByVal e As EventArgs) Handles IdGroupBox.Click
         RaiseEvent Generale_Clickka()
     End Sub
 
@@ -143,13 +143,13 @@ Partial Public Class GallaDorForm
                     ' Programmatic mode stops a header click from reordering rows unless code asks
                     ' for it.
                     dgc.SortMode = DataGridViewColumnSortMode.Programmatic
-                    If dgc.DataPropertyName = "_EFI_SF_FILLER_" Then dgc.ReadOnly = True : dgc.Visible = False
+                    If dgc.DataPropertyName = "_ELVENO_SF_FILLER_" Then dgc.ReadOnly = True : dgc.Visible = False
                 Next
 
                 For Each irow As DataGridViewRow In Tabella.Rows
                     ' Each filler value must convert to Boolean, or CBool throws. Rows marked True
                     ' become read-only so the user cannot edit padding rows.
-                    If CBool(irow.Cells("_EFI_SF_FILLER_").Value) = True Then irow.ReadOnly = True
+                    If CBool(irow.Cells("_ELVENO_SF_FILLER_").Value) = True Then irow.ReadOnly = True
                 Next
 
                 _isLoadingTable = False

@@ -43,9 +43,9 @@ Partial Public Class GallaDorForm
         If MyDataSet.Tables.Contains(NomeTabellaSelezionata) = True Then
             ' Remove Record is enabled only when the selected table has rows and the grid has a
             ' selected row.
-            EFIXdbMainMenuRemoveRecord.Enabled = MyDataSet.Tables(NomeTabellaSelezionata).Rows.Count > 0 And Tabella.SelectedRows.Count > 0
+            ELVENOXdbMainMenuRemoveRecord.Enabled = MyDataSet.Tables(NomeTabellaSelezionata).Rows.Count > 0 And Tabella.SelectedRows.Count > 0
         Else
-            EFIXdbMainMenuRemoveRecord.Enabled = False
+            ELVENOXdbMainMenuRemoveRecord.Enabled = False
 
         End If
 

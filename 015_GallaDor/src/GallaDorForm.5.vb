@@ -42,7 +42,7 @@ Partial Public Class GallaDorForm
             Case "XML", "SDBX", "PRLX", "DLIX"
                 ' The schema is written with the data so column types survive a reload. The
                 ' encoding is passed by its code page.
-                Call FileDialogModule.SaveDialogUtilities.SaveHelper.MyWriteXML_general(_remoteDeviceInterface, MyNewDataSet, LocalDatabaseFileName, XmlWriteMode.WriteSchema, XMLCreated, MyEncoding.CodePage)
+                Call FileDialogModule.SaveDialogUtilities.SharedStatus.MyWriteXML_general(_remoteDeviceInterface, MyNewDataSet, LocalDatabaseFileName, XmlWriteMode.WriteSchema, XMLCreated, MyEncoding.CodePage)
             Case "WDB", "CDB"
                 Call SalvaDatabaseTestoDaDataSet(LocalDatabaseFileName, Me._baseDatabase, MyNewDataSet, Me.Criptok_Originale, Me.Criptok_Modificata)
         End Select
@@ -594,8 +594,8 @@ Partial Public Class GallaDorForm
         NomeTabellaPulito = R
     End Function
 
-    Private Sub OnControlRemoved(sender As Object, e As ControlEventArgs)
-        FileDialogModule.SaveDialogUtilities.SaveHelper.Dispose()
+    Private Sub OnControlRemoved(sender As Object, e As ControlEventArgs) Handles MyBase.ControlRemoved
+        FileDialogModule.SaveDialogUtilities.SharedStatus.Dispose()
         _deviceStartStop.EndRemoting()
         _deviceStartStop.Dispose()
     End Sub

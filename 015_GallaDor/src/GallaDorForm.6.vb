@@ -417,7 +417,7 @@ Partial Public Class GallaDorForm
         RaiseEvent EvidenziaDifferenzeTabella_event(IndiceRigaSelezionataNellaGridDelleTabelle, True, MyIndex)
         RaiseEvent MostraTabelleDiverseInLista_event()
     End Sub
-    Private Sub OnSortBySelectedAreaColumnsClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles EFIXdbPOPSortBySelectedAreaColumns.Click
+    Private Sub OnSortBySelectedAreaColumnsClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ELVENOXdbPOPSortBySelectedAreaColumns.Click
         Tabella.Visible = False
         EseguiCaricamentoTabella_Programmatico(IndiceRigaSelezionataNellaGridDelleTabelle, True, True)
         RaiseEvent EvidenziaDifferenzeTabella_event(IndiceRigaSelezionataNellaGridDelleTabelle, True, MyIndex)
@@ -427,125 +427,125 @@ Partial Public Class GallaDorForm
     Private Sub OnAddTableClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddTableMenu.Click
         AddTable()
     End Sub
-    Private Sub OnRemoveTableClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles EFIXdbRemoveTableMenu.Click, EFIXdbRemoveTablePOP.Click
+    Private Sub OnRemoveTableClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ELVENOXdbRemoveTableMenu.Click, ELVENOXdbRemoveTablePOP.Click
         EFIDtbRemoveTable()
     End Sub
-    Private Sub OnRenameTableClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles EFIXdbRenameTableMenu.Click, EFIXdbRenameTablePOP.Click
+    Private Sub OnRenameTableClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ELVENOXdbRenameTableMenu.Click, ELVENOXdbRenameTablePOP.Click
         EFIDtbRenameTable()
     End Sub
-    Private Sub OnAddFieldClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles EFIXdbMainMenuAddFieldMenu.Click
+    Private Sub OnAddFieldClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ELVENOXdbMainMenuAddFieldMenu.Click
         AddField()
     End Sub
-    Private Sub OnRenameFieldClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles EFIXdbMainMenuRenameFieldMenu.Click, EFIXdbPOPRenameField.Click
+    Private Sub OnRenameFieldClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ELVENOXdbMainMenuRenameFieldMenu.Click, ELVENOXdbPOPRenameField.Click
         EFIDtbRenameField()
 
     End Sub
-    Private Sub OnRemoveFieldClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles EFIXdbMainMenuRemoveFieldMenu.Click, EFIXdbPOPRemoveField.Click
+    Private Sub OnRemoveFieldClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ELVENOXdbMainMenuRemoveFieldMenu.Click, ELVENOXdbPOPRemoveField.Click
         EFIDtbTableRemoveField()
     End Sub
 
-    Private Sub OnRemoveRecordClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EFIXdbMainMenuRemoveRecord.Click, EFIXdbPOPRemoveRecord.Click
+    Private Sub OnRemoveRecordClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ELVENOXdbMainMenuRemoveRecord.Click, ELVENOXdbPOPRemoveRecord.Click
         EFIDtbTableRemoveRecord()
     End Sub
-    Private Sub OnAddRecordClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EFIXdbMainMenuAddRecordMenu.Click
+    Private Sub OnAddRecordClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ELVENOXdbMainMenuAddRecordMenu.Click
         EFIdtbTableAddRecord()
     End Sub
     Public Sub AbilitaMenuTabella()
         If MyDataSet Is Nothing Or NomeTabellaSelezionata Is Nothing Then
-            EFIXdbMainMenuRemoveFieldMenu.Enabled = False
+            ELVENOXdbMainMenuRemoveFieldMenu.Enabled = False
         Else
             Try
                 If MyDataSet.Tables.Contains(NomeTabellaSelezionata) Then
                     ' Removing a field needs more than two columns, at least one row, and
                     ' SonoSolo.
-                    EFIXdbMainMenuRemoveFieldMenu.Enabled = MyDataSet.Tables(NomeTabellaSelezionata).Columns.Count > 2 And SonoSolo And MyDataSet.Tables(NomeTabellaSelezionata).Rows.Count > 0
+                    ELVENOXdbMainMenuRemoveFieldMenu.Enabled = MyDataSet.Tables(NomeTabellaSelezionata).Columns.Count > 2 And SonoSolo And MyDataSet.Tables(NomeTabellaSelezionata).Rows.Count > 0
                 Else
-                    EFIXdbMainMenuRemoveFieldMenu.Enabled = False
+                    ELVENOXdbMainMenuRemoveFieldMenu.Enabled = False
                 End If
             Catch
-                EFIXdbMainMenuRemoveFieldMenu.Enabled = False
+                ELVENOXdbMainMenuRemoveFieldMenu.Enabled = False
             End Try
         End If
         If MyDataSet Is Nothing Or NomeTabellaSelezionata Is Nothing Then
-            EFIXdbPOPRemoveField.Enabled = False
+            ELVENOXdbPOPRemoveField.Enabled = False
         Else
             Try
                 If MyDataSet.Tables.Contains(NomeTabellaSelezionata) Then
-                    EFIXdbPOPRemoveField.Enabled = MyDataSet.Tables(NomeTabellaSelezionata).Columns.Count > 2 And SonoSolo And MyDataSet.Tables(NomeTabellaSelezionata).Rows.Count > 0
+                    ELVENOXdbPOPRemoveField.Enabled = MyDataSet.Tables(NomeTabellaSelezionata).Columns.Count > 2 And SonoSolo And MyDataSet.Tables(NomeTabellaSelezionata).Rows.Count > 0
                 Else
-                    EFIXdbPOPRemoveField.Enabled = False
+                    ELVENOXdbPOPRemoveField.Enabled = False
                 End If
             Catch
-                EFIXdbPOPRemoveField.Enabled = False
+                ELVENOXdbPOPRemoveField.Enabled = False
             End Try
         End If
         If MyDataSet Is Nothing Or NomeTabellaSelezionata Is Nothing Then
-            EFIXdbMainMenuRenameFieldMenu.Enabled = False
+            ELVENOXdbMainMenuRenameFieldMenu.Enabled = False
         Else
             Try
                 If MyDataSet.Tables.Contains(NomeTabellaSelezionata) Then
-                    EFIXdbMainMenuRenameFieldMenu.Enabled = SonoSolo And MyDataSet.Tables(NomeTabellaSelezionata).Rows.Count > 0
+                    ELVENOXdbMainMenuRenameFieldMenu.Enabled = SonoSolo And MyDataSet.Tables(NomeTabellaSelezionata).Rows.Count > 0
                 Else
-                    EFIXdbMainMenuRenameFieldMenu.Enabled = False
+                    ELVENOXdbMainMenuRenameFieldMenu.Enabled = False
                 End If
             Catch
-                EFIXdbMainMenuRenameFieldMenu.Enabled = False
+                ELVENOXdbMainMenuRenameFieldMenu.Enabled = False
             End Try
         End If
         If MyDataSet Is Nothing Or NomeTabellaSelezionata Is Nothing Then
-            EFIXdbPOPRenameField.Enabled = False
+            ELVENOXdbPOPRenameField.Enabled = False
         Else
             Try
                 If MyDataSet.Tables.Contains(NomeTabellaSelezionata) Then
-                    EFIXdbPOPRenameField.Enabled = SonoSolo And MyDataSet.Tables(NomeTabellaSelezionata).Rows.Count > 0
+                    ELVENOXdbPOPRenameField.Enabled = SonoSolo And MyDataSet.Tables(NomeTabellaSelezionata).Rows.Count > 0
                 Else
-                    EFIXdbPOPRenameField.Enabled = False
+                    ELVENOXdbPOPRenameField.Enabled = False
                 End If
             Catch
-                EFIXdbPOPRenameField.Enabled = False
+                ELVENOXdbPOPRenameField.Enabled = False
             End Try
         End If
         Try
-            EFIXdbMainMenuAddFieldMenu.Enabled = SonoSolo
+            ELVENOXdbMainMenuAddFieldMenu.Enabled = SonoSolo
 
         Catch
-            EFIXdbMainMenuAddFieldMenu.Enabled = False
+            ELVENOXdbMainMenuAddFieldMenu.Enabled = False
         End Try
 
 
         If MyDataSet Is Nothing Or NomeTabellaSelezionata Is Nothing Then
-            EFIXdbMainMenuRemoveRecord.Enabled = False
+            ELVENOXdbMainMenuRemoveRecord.Enabled = False
         Else
             Try
                 If MyDataSet.Tables.Contains(NomeTabellaSelezionata) Then
-                    EFIXdbMainMenuRemoveRecord.Enabled = MyDataSet.Tables(NomeTabellaSelezionata).Rows.Count > 0
+                    ELVENOXdbMainMenuRemoveRecord.Enabled = MyDataSet.Tables(NomeTabellaSelezionata).Rows.Count > 0
                 Else
-                    EFIXdbMainMenuRemoveRecord.Enabled = False
+                    ELVENOXdbMainMenuRemoveRecord.Enabled = False
                 End If
             Catch
-                EFIXdbMainMenuRemoveRecord.Enabled = False
+                ELVENOXdbMainMenuRemoveRecord.Enabled = False
             End Try
         End If
 
         Try
             ' A Nothing table name compares equal to "" in Visual Basic, so it also disables
             ' adding records.
-            EFIXdbMainMenuAddRecordMenu.Enabled = NomeTabellaSelezionata <> ""
+            ELVENOXdbMainMenuAddRecordMenu.Enabled = NomeTabellaSelezionata <> ""
 
         Catch
-            EFIXdbMainMenuAddRecordMenu.Enabled = False
+            ELVENOXdbMainMenuAddRecordMenu.Enabled = False
         End Try
 
         If MyDataSet Is Nothing Or NomeTabellaSelezionata Is Nothing Then
-            EFIXdbRemoveTableMenu.Enabled = False
+            ELVENOXdbRemoveTableMenu.Enabled = False
         Else
             Try
 
                 ' The last remaining table can never be removed.
-                EFIXdbRemoveTableMenu.Enabled = MyDataSet.Tables.Count > 1
+                ELVENOXdbRemoveTableMenu.Enabled = MyDataSet.Tables.Count > 1
 
             Catch
-                EFIXdbRemoveTableMenu.Enabled = False
+                ELVENOXdbRemoveTableMenu.Enabled = False
             End Try
         End If
     End Sub
@@ -620,7 +620,7 @@ Fine:
     Private Sub OnClonePopClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ClonePOP.Click
         RaiseEvent ClonePOP_event(sender, e, MyIndex)
     End Sub
-    Private Sub OnCloneSelectedAreaClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles EFIXdbPOPCloneSelectedArea.Click
+    Private Sub OnCloneSelectedAreaClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ELVENOXdbPOPCloneSelectedArea.Click
         RaiseEvent CloneSelectedAreaPOP_event(sender, e, MyIndex)
     End Sub
     Private Sub RaiseToolStripGeneraleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles ToolStrip1.ItemClicked

@@ -499,7 +499,7 @@ Partial Public Class GallaDorForm
         'Search
         '
         Me.Search.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text
-        Me.Search.Image = CType(resources.GetObject("Search.Image"), System.Drawing.Image)
+        If GetType(GallaDorForm).Assembly.GetManifestResourceInfo(resources.BaseName & ".resources") IsNot Nothing Then Me.Search.Image = CType(resources.GetObject("Search.Image"), System.Drawing.Image)
         Me.Search.ImageTransparentColor = System.Drawing.Color.Magenta
         Me.Search.Name = "Search"
         Me.Search.Size = New System.Drawing.Size(46, 22)

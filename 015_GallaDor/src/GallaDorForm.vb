@@ -95,13 +95,5 @@ Partial Public Class GallaDorForm
 
     Private _components As System.ComponentModel.IContainer
 
-    Friend WithEvents EFIXdbPOPRemoveRecord As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents EFIXdbPOPRenameField As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents EFIXdbPOPRemoveField As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents EFIXdbPOPResizeTextField As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents EFIXdbPOPSortBySelectedAreaColumns As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents EFIXdbPOPCloneTableSize_Separator As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents EFIXdbPOPRemoveRecord_Separator As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents EFIXdbPOPSelectedArea_Separator As System.Windows.Forms.ToolStripSeparator
 
 End Class
