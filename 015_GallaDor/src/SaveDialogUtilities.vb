@@ -2,7 +2,7 @@ Namespace Global.FileDialogModule
 
     ''' <summary>
     ''' The pane's file dialogs and the device-list manager (EvmeLor) its XML files are written
-    ''' through. Chosen names come back trimmed and upper-cased, as the pane's own ScegliFileOpen.
+    ''' through. Chosen names come back trimmed.
     ''' </summary>
     Friend Module SaveDialogUtilities
 
@@ -29,7 +29,7 @@ Namespace Global.FileDialogModule
                 FileDialog.InitialDirectory = DefaultDirectory
                 FileDialog.Filter = FilterString
                 If FileDialog.ShowDialog() <> DialogResult.OK OrElse Trim(FileDialog.FileName) = "" Then Return False
-                Filename = UCase(Trim(FileDialog.FileName))
+                Filename = Trim(FileDialog.FileName)
                 Return True
             End Using
         End Function

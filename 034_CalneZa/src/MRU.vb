@@ -13,7 +13,6 @@ Public Class MRU
     Private ReadOnly _anchor As ToolStripMenuItem
     Private ReadOnly _maxEntries As Integer
     Private ReadOnly _files As New List(Of String)
-    Private ReadOnly _items As New List(Of ToolStripMenuItem)
 
     Public Sub New(ByVal appName As String, ByVal anchor As ToolStripMenuItem, ByVal maxEntries As Integer)
         _keyName = "Software\" & appName & "\MRU"
@@ -57,21 +56,22 @@ Public Class MRU
         Show()
     End Sub
 
-    ''' <summary>Rebuilds the menu items "1 path", "2 path"… right after the anchor item.</summary>
+    ''' <summary>
+    ''' Rebuilds the menu items "1 path", "2 path"… right after the anchor item, in place of those
+    ''' of any list made before for the same program.
+    ''' </summary>
     Private Sub Show()
         Dim menu As ToolStrip = _anchor.Owner
         If menu Is Nothing Then Return
-        For Each item As ToolStripMenuItem In _items
+        For Each item As ToolStripItem In menu.Items.Cast(Of ToolStripItem)().Where(Function(i) Equals(i.Tag, _keyName)).ToList()
             menu.Items.Remove(item)
         Next
-        _items.Clear()
         Dim position As Integer = menu.Items.IndexOf(_anchor) + 1
         For i As Integer = 0 To _files.Count - 1
             Dim fileName As String = _files(i)
-            Dim item As New ToolStripMenuItem((i + 1).ToString & " " & fileName)
+            Dim item As New ToolStripMenuItem((i + 1).ToString & " " & fileName) With {.Tag = _keyName}
             AddHandler item.Click, Sub() RaiseEvent OpenFile(fileName)
             menu.Items.Insert(position + i, item)
-            _items.Add(item)
         Next
     End Sub
 

@@ -339,7 +339,7 @@ namespace DevComponents.DotNetBar.SuperGrid
             SelectionMode = DataGridViewSelectionMode.FullRowSelect, RowHeadersWidth = 24, BackgroundColor = SystemColors.Window
         };
         GridPanel primary;
-        bool dirty = true, columnsDirty = true, pending, syncing;
+        bool dirty = true, columnsDirty = true, pending, syncing, activating;
         GridCell lastActive;
 
         public SuperGridControl()
@@ -357,7 +357,7 @@ namespace DevComponents.DotNetBar.SuperGrid
                 var old = lastActive; lastActive = cell;
                 CellActivated?.Invoke(this, new GridCellActivatedEventArgs(primary, old, cell));
             };
-            view.SelectionChanged += (s, e) => { if (!syncing) SelectionChanged?.Invoke(this, new GridEventArgs(primary)); };
+            view.SelectionChanged += (s, e) => { if (!syncing && !activating) SelectionChanged?.Invoke(this, new GridEventArgs(primary)); };
             view.CellClick += (s, e) => { var c = CellAt(e.RowIndex, e.ColumnIndex); if (c != null) RunEditor(c); };
             view.CellDoubleClick += (s, e) =>
             {
@@ -590,8 +590,16 @@ namespace DevComponents.DotNetBar.SuperGrid
             Sync();
             if (r == null || r.ViewRow == null || r.ViewRow.DataGridView != view) return;
             int c = column >= 0 ? column : Enumerable.Range(0, view.Columns.Count).FirstOrDefault(i => view.Columns[i].Visible);
-            if (c < view.Columns.Count && view.Columns[c].Visible) view.CurrentCell = r.ViewRow.Cells[c];
-            r.ViewRow.Selected = true;
+            // Activating a cell of the selected row leaves the selection as it is: no SelectionChanged.
+            bool wasSelected = r.ViewRow.Selected;
+            activating = true;
+            try
+            {
+                if (c < view.Columns.Count && view.Columns[c].Visible) view.CurrentCell = r.ViewRow.Cells[c];
+                r.ViewRow.Selected = true;
+            }
+            finally { activating = false; }
+            if (!wasSelected) SelectionChanged?.Invoke(this, new GridEventArgs(primary));
         }
     }
 
