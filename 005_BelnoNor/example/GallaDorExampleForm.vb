@@ -1,8 +1,8 @@
 ''' <summary>
 ''' Example host of the device-database panes: a GallaDorArray on this form with two panes side by
 ''' side. It does the host's part only: it shows a database's tables once a pane has loaded it,
-''' and colours the cells of each shown table against the other pane (gold: different, moccasin:
-''' missing there).
+''' tells a pane which field was clicked, and colours the cells of each shown table against the
+''' other pane (gold: different, moccasin: missing there).
 ''' </summary>
 Public Class GallaDorExampleForm
     Inherits Form
@@ -25,6 +25,9 @@ Public Class GallaDorExampleForm
             AddHandler pane.TableLoaded2, AddressOf CompareTables
             AddHandler pane.TableCellChanged, Sub(row As Integer, field As Integer) CompareTables()
             AddHandler pane.TableRowValidated, AddressOf CompareTables
+            ' The field that the field menus act on is the one last clicked.
+            AddHandler pane.TableCellMouseClick, Sub(e As DataGridViewCellMouseEventArgs) pane.SelectedColumn = e.ColumnIndex
+            AddHandler pane.TableColumnHeaderMouseClick, Sub(e As DataGridViewCellMouseEventArgs) pane.SelectedColumn = e.ColumnIndex
         Next
         Panes(0).Dock = DockStyle.Fill
         Panes(1).Dock = DockStyle.Right

@@ -256,7 +256,7 @@ Partial Public Class GallaDorForm
         RaiseEvent GeneralClick()
     End Sub
 
-    Private Sub OnRowHeaderMouseClick(e As Object, o As DataGridViewCellMouseEventArgs) Handles Tabella.ColumnHeaderMouseClick
+    Private Sub OnRowHeaderMouseClick(e As Object, o As DataGridViewCellMouseEventArgs) Handles Tabella.RowHeaderMouseClick
         RaiseEvent TableRowHeaderMouseClick(o)
         RaiseEvent GeneralClick()
     End Sub
