@@ -54,7 +54,7 @@ namespace Nevron.Chart
                 if (r.Width <= 0 || r.Height <= 0) r = new RectangleF(0, 0, 400, 300);
                 if (Is3D) return RectangleF.Inflate(r, -10, -10);
                 int left = VisibleVertical(AxisDockZone.FrontLeft).Count(), right = VisibleVertical(AxisDockZone.FrontRight).Count();
-                float l = 10 + 55 * left, rr = 10 + 55 * right, t = 10, b = Axis(StandardAxis.PrimaryX).Visible ? 35 : 10;
+                float l = 10 + 55 * left, rr = 20 + 55 * right, t = 10, b = Axis(StandardAxis.PrimaryX).Visible ? 35 : 10;
                 return new RectangleF(r.X + l, r.Y + t, Math.Max(10, r.Width - l - rr), Math.Max(10, r.Height - t - b));
             }
         }
@@ -148,8 +148,9 @@ namespace Nevron.Chart
             double rot = Projection.Rotation * Math.PI / 180, ele = Projection.Elevation * Math.PI / 180;
             double x1 = x * Math.Cos(rot) + z * Math.Sin(rot);
             double z1 = -x * Math.Sin(rot) + z * Math.Cos(rot);
-            double y2 = y * Math.Cos(ele) - z1 * Math.Sin(ele);
-            double z2 = y * Math.Sin(ele) + z1 * Math.Cos(ele);
+            // Seen from above: the far side (large z) rises on the screen; z2 grows away from the viewer.
+            double y2 = y * Math.Cos(ele) + z1 * Math.Sin(ele);
+            double z2 = -y * Math.Sin(ele) + z1 * Math.Cos(ele);
             return new[] { x1, y2, z2 };
         }
 
@@ -184,7 +185,7 @@ namespace Nevron.Chart
                         NVector3DF[] c = { SurfaceModel(s, x, z), SurfaceModel(s, x + 1, z), SurfaceModel(s, x + 1, z + 1), SurfaceModel(s, x, z + 1) };
                         cells.Add(Tuple.Create(s, x, z, c.Select(Project).ToArray(), c.Average(v => ViewDepth(v))));
                     }
-            return cells.OrderBy(c => c.Item5);
+            return cells.OrderByDescending(c => c.Item5);
         }
 
         // ------------------------------------------------------------ painting
@@ -324,16 +325,8 @@ namespace Nevron.Chart
                 if (Wall(ChartWallType.Left).Visible) g.DrawPolygon(wall, new[] { P(0, 0, 0), P(0, 0, D), P(0, H, D), P(0, H, 0) });
                 g.DrawLine(Pens.Gray, P(0, 0, 0), P(W, 0, 0));
                 g.DrawLine(Pens.Gray, P(0, 0, 0), P(0, 0, D));
-                g.DrawLine(Pens.Gray, P(0, 0, 0), P(0, H, 0));
+                g.DrawLine(Pens.Gray, P(0, 0, D), P(0, H, D));
             }
-            using (var f = new Font("Microsoft Sans Serif", 7f))
-            {
-                NAxis ax = Axis(StandardAxis.PrimaryX), ay = Axis(StandardAxis.PrimaryY), az = Axis(StandardAxis.Depth);
-                foreach (double t in Ticks(ax.ViewRange, 5)) g.DrawString(Format(t), f, Brushes.Black, P((float)ax.TransformScaleToModel(false, t), 0, 0));
-                foreach (double t in Ticks(ay.ViewRange, 5)) { PointF q = P(0, (float)ay.TransformScaleToModel(false, t), 0); g.DrawString(Format(t), f, Brushes.Black, q.X - 35, q.Y - 6); }
-                if (az.Visible) foreach (double t in Ticks(az.ViewRange, 5)) g.DrawString(Format(t), f, Brushes.Black, P(W, 0, (float)az.TransformScaleToModel(false, t)));
-            }
-
             NRange1DD yr = Axis(StandardAxis.PrimaryY).ViewRange;
             foreach (var cell in Cells())
             {
@@ -344,6 +337,15 @@ namespace Nevron.Chart
                 using (var b = new SolidBrush(color)) g.FillPolygon(b, cell.Item4);
                 using (Pen pen = s.BorderStyle.CreatePen()) g.DrawPolygon(pen, cell.Item4);
             }
+            // Scale labels over the surface: X along the front, heights on the back-left edge, Z along the right.
+            using (var f = new Font("Microsoft Sans Serif", 7f))
+            {
+                NAxis ax = Axis(StandardAxis.PrimaryX), ay = Axis(StandardAxis.PrimaryY), az = Axis(StandardAxis.Depth);
+                foreach (double t in Ticks(ax.ViewRange, 5)) g.DrawString(Format(t), f, Brushes.Black, P((float)ax.TransformScaleToModel(false, t), 0, 0));
+                foreach (double t in Ticks(ay.ViewRange, 5)) { PointF q = P(0, (float)ay.TransformScaleToModel(false, t), D); g.DrawString(Format(t), f, Brushes.Black, q.X - 35, q.Y - 6); }
+                if (az.Visible) foreach (double t in Ticks(az.ViewRange, 5)) g.DrawString(Format(t), f, Brushes.Black, P(W, 0, (float)az.TransformScaleToModel(false, t)));
+            }
+
         }
 
         // ------------------------------------------------------------ hit testing

@@ -147,6 +147,7 @@ namespace Nevron.Chart.WinForm
         /// <summary>What is under the pixel (x, y): a data point of a series or a cell of a surface, or else the chart.</summary>
         public NHitTestResult HitTest(int x, int y)
         {
+            RecalcLayout();
             NChart chart = ChartAt(new Point(x, y));
             if (chart == null) return new NHitTestResult(ChartElement.Nothing, null, null, -1);
             return chart.HitTest(new PointF(x, y));
