@@ -262,12 +262,16 @@ namespace Nevron.Chart
         public override NRange1DD GetViewRange(NRange1DD dataRange, bool inflate) { return dataRange; }
     }
 
-    /// <summary>Shows a fixed range.</summary>
+    /// <summary>Shows a given range; an end that is not fixed follows the series (027 passes Not automatic).</summary>
     public class NRangeAxisView : NAxisView
     {
         private readonly NRange1DD range;
-        public NRangeAxisView(NRange1DD range, bool beginAuto, bool endAuto) { this.range = range; }
-        public override NRange1DD GetViewRange(NRange1DD dataRange, bool inflate) { return range; }
+        private readonly bool fixedBegin, fixedEnd;
+        public NRangeAxisView(NRange1DD range, bool fixedBegin, bool fixedEnd) { this.range = range; this.fixedBegin = fixedBegin; this.fixedEnd = fixedEnd; }
+        public override NRange1DD GetViewRange(NRange1DD dataRange, bool inflate)
+        {
+            return new NRange1DD(fixedBegin ? range.Begin : dataRange.Begin, fixedEnd ? range.End : dataRange.End);
+        }
     }
 
     public class NScaleLabelAngle

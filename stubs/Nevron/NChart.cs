@@ -30,6 +30,9 @@ namespace Nevron.Chart
 
         private readonly Dictionary<ChartWallType, NChartWall> walls;
 
+        /// <summary>Docked to a side, a chart still takes all the room left.</summary>
+        internal override SizeF Measure(Graphics g, SizeF available) { return available; }
+
         public NSeriesCollection Series { get; private set; }
         public NAxisCollection Axes { get; private set; }
         public NProjection Projection { get; private set; }
@@ -216,7 +219,6 @@ namespace Nevron.Chart
         private void Paint2D(Graphics g)
         {
             RectangleF p = PlotArea;
-            g.FillRectangle(Brushes.White, p);
             NAxis xAxis = Axis(StandardAxis.PrimaryX), yAxis = Axis(StandardAxis.PrimaryY);
 
             using (var grid = new Pen(Color.Gainsboro))
