@@ -12,7 +12,9 @@ using Nevron.GraphicsCore;
 
 namespace Nevron.Chart
 {
-    public enum StandardAxis { PrimaryY, PrimaryX, SecondaryY, SecondaryX, Depth }
+    /// <summary>The chart's own axes, in the order of its Axes list (027 takes Axes(0) as the X axis, 024 Axis(2) as the
+    /// secondary Y axis); custom axes follow them.</summary>
+    public enum StandardAxis { PrimaryX, PrimaryY, SecondaryY, SecondaryX, Depth }
     public enum AxisOrientation { Horizontal, Vertical, Depth }
     public enum AxisDockZone { FrontLeft, FrontRight, FrontBottom, FrontTop }
     public enum ChartWallType { Back, Floor, Left, Right }

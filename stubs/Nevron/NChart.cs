@@ -16,8 +16,8 @@ namespace Nevron.Chart
         {
             Series = new NSeriesCollection { Chart = this };
             Axes = new NAxisCollection { Chart = this };
-            Axes.Add(new NCartesianAxis(this, (int)StandardAxis.PrimaryY, AxisOrientation.Vertical, AxisDockZone.FrontLeft));
             Axes.Add(new NCartesianAxis(this, (int)StandardAxis.PrimaryX, AxisOrientation.Horizontal, AxisDockZone.FrontBottom));
+            Axes.Add(new NCartesianAxis(this, (int)StandardAxis.PrimaryY, AxisOrientation.Vertical, AxisDockZone.FrontLeft));
             Axes.Add(new NCartesianAxis(this, (int)StandardAxis.SecondaryY, AxisOrientation.Vertical, AxisDockZone.FrontRight) { Visible = false });
             Axes.Add(new NCartesianAxis(this, (int)StandardAxis.SecondaryX, AxisOrientation.Horizontal, AxisDockZone.FrontTop) { Visible = false });
             Axes.Add(new NCartesianAxis(this, (int)StandardAxis.Depth, AxisOrientation.Depth, AxisDockZone.FrontBottom));

@@ -160,19 +160,31 @@ namespace Nevron.Chart.WinForm
 
         public new void Invalidate()
         {
-            if (!painting) base.Invalidate();
+            if (painting) refreshAsked = true; else base.Invalidate();
         }
+
+        /// <summary>Asked during a paint (by a paint callback that moves labels and watermarks after the chart is
+        /// drawn), the control paints once more afterwards instead of inside the paint.</summary>
+        public override void Refresh()
+        {
+            if (painting) refreshAsked = true; else base.Refresh();
+        }
+
+        private bool refreshAsked, followUp;
 
         protected override void OnPaint(PaintEventArgs e)
         {
             base.OnPaint(e);
             painting = true;
+            refreshAsked = false;
             try
             {
                 RecalcLayout();
                 foreach (NPanel p in Panels.ToArray()) p.PaintAll(e.Graphics, this);
             }
             finally { painting = false; }
+            followUp = refreshAsked && !followUp;
+            if (followUp) base.Invalidate();
         }
 
         protected override void OnMouseDown(MouseEventArgs e)
