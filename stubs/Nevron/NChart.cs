@@ -229,7 +229,8 @@ namespace Nevron.Chart
 
             GraphicsState clip = g.Save();
             g.SetClip(p);
-            foreach (NSeriesBase s in Series)
+            // Areas first, behind the lines (027 adds a background-coloured area under its curves to catch clicks).
+            foreach (NSeriesBase s in Series.OfType<NAreaSeries>().Concat(Series.Cast<NSeriesBase>().Where(x => !(x is NAreaSeries))))
             {
                 var xy = s as NXYSeries;
                 if (xy == null || !s.Visible || xy.GetDataPointCount() == 0) continue;
@@ -371,7 +372,7 @@ namespace Nevron.Chart
             foreach (NSeriesBase s in Series)
             {
                 var xy = s as NXYSeries;
-                if (xy == null || !s.Visible) continue;
+                if (xy == null || xy is NAreaSeries || !s.Visible) continue;
                 NAxis ya = s.YAxis(this);
                 for (int i = 0; i < xy.GetDataPointCount(); i++)
                 {
@@ -381,7 +382,23 @@ namespace Nevron.Chart
                     if (d < bestDistance) { bestDistance = d; best = new NHitTestResult(ChartElement.Series, this, s, i); }
                 }
             }
-            return best ?? new NHitTestResult(PlotArea.Contains(point) ? ChartElement.Chart : ChartElement.Nothing, this, null, -1);
+            if (best != null) return best;
+            // Inside an area: the segment under the point.
+            foreach (NAreaSeries s in Series.OfType<NAreaSeries>().Where(x => x.Visible))
+            {
+                NAxis ya = s.YAxis(this);
+                float baseY = Point2D(0, ya.ViewRange.Begin, xAxis, ya).Y;
+                for (int i = 0; i + 1 < s.GetDataPointCount(); i++)
+                {
+                    PointF a = Point2D(s.X(i), s.Values[i], xAxis, ya), b = Point2D(s.X(i + 1), s.Values[i + 1], xAxis, ya);
+                    using (var path = new GraphicsPath())
+                    {
+                        path.AddPolygon(new[] { new PointF(a.X, baseY), a, b, new PointF(b.X, baseY) });
+                        if (path.IsVisible(point)) return new NHitTestResult(ChartElement.Series, this, s, i);
+                    }
+                }
+            }
+            return new NHitTestResult(PlotArea.Contains(point) ? ChartElement.Chart : ChartElement.Nothing, this, null, -1);
         }
 
         private static double DistanceToSegment(PointF p, PointF a, PointF b)
