@@ -164,8 +164,6 @@ namespace Nevron.Chart
 
         public int GetDataPointCount() { return Values.Count; }
 
-        public void ClearDataPoints() { Values.Clear(); XValues.Clear(); }
-
         /// <summary>Puts the point at index, replacing the one there or, at the end, adding it.</summary>
         public void StoreDataPoint(int index, NDataPoint point)
         {
@@ -219,11 +217,9 @@ namespace Nevron.Chart
         public NGridSurfaceData Data { get; private set; }
         public NDataSeries<double> XValues { get; private set; }
         public NDataSeries<double> ZValues { get; private set; }
-        public bool UseXValues { get; set; }
-        public bool UseZValues { get; set; }
 
-        internal double X(int i) { return UseXValues && i < XValues.Count ? XValues[i] : i; }
-        internal double Z(int i) { return UseZValues && i < ZValues.Count ? ZValues[i] : i; }
+        internal double X(int i) { return i < XValues.Count ? XValues[i] : i; }
+        internal double Z(int i) { return i < ZValues.Count ? ZValues[i] : i; }
     }
 
     public class NSeriesCollection : NChartElementCollection
@@ -383,7 +379,6 @@ namespace Nevron.Chart
             Items.Add(line);
             return line;
         }
-        public int Add(NAxisConstLine line) { Items.Add(line); return Items.Count - 1; }
     }
 
     public class NAxis

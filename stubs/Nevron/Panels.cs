@@ -24,7 +24,6 @@ namespace Nevron.Chart
     /// <summary>Called by the control around the painting of a panel.</summary>
     public abstract class NPaintCallback
     {
-        public virtual void OnBeforePaint(NPanel panel, NPanelPaintEventArgs eventArgs) { }
         public virtual void OnAfterPaint(NPanel panel, NPanelPaintEventArgs eventArgs) { }
     }
 
@@ -107,7 +106,6 @@ namespace Nevron.Chart
         {
             if (!Visible) return;
             var args = new NPanelPaintEventArgs(g);
-            PaintCallback?.OnBeforePaint(this, args);
             Paint(g);
             foreach (NPanel child in ChildPanels.ToArray()) child.PaintAll(g, control);
             PaintCallback?.OnAfterPaint(this, args);
@@ -289,7 +287,6 @@ namespace Nevron.Chart
             Changed();
         }
 
-        public int IndexOf(NPanel panel) { return items.IndexOf(panel); }
         public IEnumerator GetEnumerator() { return items.ToList().GetEnumerator(); }
         internal NPanel[] ToArray() { return items.ToArray(); }
 
