@@ -16,6 +16,8 @@ Partial Public Class EvmeLor
     Public Enum AlterDeviceEnum
         CanAlterDevice = 0
         DoNotAlterDevice = 1
+        ' ECTServer.ECT loads its devices with this value.
+        LoadDevice_AlwaysOpenThem = 2
     End Enum
     Public Structure FileListType
         Public Name As String

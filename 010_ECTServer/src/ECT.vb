@@ -500,9 +500,11 @@ Public Class ECT
                Dim bitIndex As Integer = 2
                Dim espressione As Integer = valore_dei_bit(rights(rightsIndex + 1), bitIndex, bitIndex, False)
                If espressione = 0 Then
+                  ReleaseLock()
                   Return False
                End If
             Catch ex As Exception
+               ReleaseLock()
                Return False
             End Try
 
@@ -537,10 +539,12 @@ Public Class ECT
                Dim espressione As Integer = valore_dei_bit(rights(rightsIndex + 1), bitIndex, bitIndex, False)
 
                If espressione = 0 Then
+                  ReleaseLock()
                   Return False
                End If
 
             Catch ex As Exception
+               ReleaseLock()
                Return False
             End Try
 
@@ -573,10 +577,12 @@ Public Class ECT
                Dim espressione As Integer = valore_dei_bit(rights(rightsIndex + 1), bitIndex, bitIndex, False)
 
                If espressione = 0 Then
+                  ReleaseLock()
                   Return False
                End If
 
             Catch ex As Exception
+               ReleaseLock()
                Return False
             End Try
          End If
@@ -1272,12 +1278,12 @@ Public Class ECT
       ' channels was resized to the name count with Preserve, so slots with an unchanged name and
       ' device keep their state and skip re-initialisation.
       For sc1 As Integer = 0 To ECTChannelName.Length - 1
-         If InitChannel(sc1, deviceName, DevKey, ECTChannelName(sc1)) Then
+         If Not InitChannel(sc1, deviceName, DevKey, ECTChannelName(sc1)) Then
             DecodeERROR = True
          End If
       Next
 
-      Return DecodeERROR
+      Return Not DecodeERROR
 
    End Function
 
@@ -1955,7 +1961,7 @@ Public Class ECT
          readStates.Add(deviceKey, Nothing)
       End If
       If readStates(deviceKey).RangeCount + size > UBound(ranges) Then
-         ReDim ranges(UBound(ranges) * 2 + size)
+         ReDim Preserve ranges(UBound(ranges) * 2 + size)
       End If
       Dim sc1 As Long
       Dim c8 As Long
@@ -2305,18 +2311,13 @@ Public Class ECT
 
          supAddr.Clear()
 
-         If AcquireLock() = 1 Then
-
-            For Each Item As KeyValuePair(Of Long, List(Of Byte)) In Start
-               Dim bytearray() As Byte = Item.Value.ToArray
-               ' Every chunk is sent with loadedDeviceKey, so all channels go to the device
-               ' resolved last.
-               activeServerNode.ECTCommObj.WriteCAN_XBasedBuffer(loadedDeviceKey, Item.Key, bytearray, 0, bytearray.Length, msgLen, WaitMs)
-            Next
-
-            ReleaseLock()
-
-         End If
+         ' The public Write methods already hold the lock.
+         For Each Item As KeyValuePair(Of Long, List(Of Byte)) In Start
+            Dim bytearray() As Byte = Item.Value.ToArray
+            ' Every chunk is sent with loadedDeviceKey, so all channels go to the device
+            ' resolved last.
+            activeServerNode.ECTCommObj.WriteCAN_XBasedBuffer(loadedDeviceKey, Item.Key, bytearray, 0, bytearray.Length, msgLen, WaitMs)
+         Next
 
          Start.Clear()
 
