@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
-using MDFReader34;
+using static ElneTix.MDFReader34;
 
 using CalneZa;
 

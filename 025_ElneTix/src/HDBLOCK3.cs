@@ -86,9 +86,8 @@ namespace ElneTix
                 this._project = (encoding.GetString(br.ReadBytes(32))).clean0();
                 this._subject = (encoding.GetString(br.ReadBytes(32))).clean0();
 
-                // The date is stored with colons as separators, so they are turned into slashes
-                // before parsing. The parse depends on the current culture.
-                DateTime dateAndTime = DateTime.Parse(this._dateString.Replace(":", "/") + " " + this._timeString);
+                // The date is stored as DD:MM:YYYY and the time as HH:MM:SS.
+                DateTime dateAndTime = DateTime.ParseExact(this._dateString + " " + this._timeString, "dd:MM:yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture);
                 DateTime unixEra = new DateTime(1970, 1, 1);
                 DateTime date = dateAndTime;
                 // Ticks are 100 ns units, so the tick difference from 1970-01-01 is multiplied by

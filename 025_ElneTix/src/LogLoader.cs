@@ -54,7 +54,7 @@ namespace ElneTix
 
                 // The last opened type comes first in the filter list. A stored type not in the
                 // switch gets the default order, with MDF first.
-                ECTSetting pippo = ApplicationLevelSettingsObj.GetGeneralSetting("LastOpenedLogFileType", ("EBL")); //in base all'ultimo file di log aperto, procede alla ricerca in cascata
+                JalroTec pippo = ApplicationLevelSettingsObj.GetGeneralSetting("LastOpenedLogFileType", ("EBL")); //in base all'ultimo file di log aperto, procede alla ricerca in cascata
                 string ext_primo = pippo.settingValue;
 
                 bool enabletdms = true;

@@ -4,7 +4,7 @@ using System.ComponentModel;
 using System.Data;
 using System.Linq;
 using System.Text;
-using CommonStructures;
+using static ElneTix.CommonStructures;
 using CalneZa;
 using System.IO;
 using System.Xml;
@@ -49,7 +49,7 @@ namespace ElneTix
                 // Only a version 4 file that the in-house reader rejects as unsupported is retried
                 // through the library reader; every other failure is returned as is with the
                 // in-house error code and text.
-                if( (mdf.Error == MDFReader34.MDFReadError.unsupportedVersion) && (mdf.GetMDFVersion().major == 4) ) 
+                if( (mdf.Error == MDFReader34.MDFReadError.unsupportedVersion) && (mdf.VersionNumber.major == 4) ) 
                 {
                     JNMDFReadError jnErrorCode = JNMDFReadError.ok;
                     success = WelneRex3LoadMDF34JNPart(filename, ref duration, ref ChannelsYValues, ref TimeChannels, ref Channels, ref TriggerTimes, ref partInfo, ref partDescription, ref jnErrorCode, ref errorString);
@@ -77,7 +77,7 @@ namespace ElneTix
 
 
             partDescription = mdf.Comment;
-            partInfo.mdfFileVersion = mdf.GetMDFVersion().ToString();
+            partInfo.mdfFileVersion = mdf.VersionNumber.ToString();
             partInfo.datev = mdf.Hdblock.DateString.Replace(":", "/"); 
             partInfo.timev = mdf.Hdblock.TimeString;
             partInfo.author = mdf.Hdblock.Author;

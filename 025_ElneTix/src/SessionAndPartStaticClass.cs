@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using Microsoft.VisualBasic;
-using ECTASAP2;
 using CalneZa;
 using ECTSCLibrary2;
 

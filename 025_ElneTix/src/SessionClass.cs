@@ -50,7 +50,7 @@ namespace ElneTix
             //una sessione gestisce un numero qualsiasi di parti
             for (int ii = 0; ii < parti.Count; ii++)
             {
-                parti[ii].writeEBL(ownerform, MyBinaryWriter);
+                parti[ii].SaveToBinary(ownerform, MyBinaryWriter);
             }
         }
 
@@ -92,7 +92,7 @@ namespace ElneTix
             {
                 PartClass pp = new PartClass(CommonEnums.dataFileTypeEnum.EBL);
 
-                if (pp.readEBL(ownerform, MyBinaryReader, versione, jj) == true)
+                if (pp.LoadFromBinary(ownerform, MyBinaryReader, versione, jj) == true)
                 { //carica la parte
                     pp.IntestazioneMiaSessione = intestazione;
                     // The part gets its index and whether the session holds more than one part.
@@ -127,7 +127,7 @@ namespace ElneTix
             parti = new List<PartClass>();
             PartClass pp = new PartClass(CommonEnums.dataFileTypeEnum.none);
 
-            if (pp.ReadEmptyFromChannelTable(ownerform, channelTable, 0) == true)//carica la parte
+            if (pp.LoadFromChannelTable(ownerform, channelTable, 0) == true)//carica la parte
             {
                 pp.IntestazioneMiaSessione = intestazione;
                 pp.FixChannelFields(ownerform, 0, false);
@@ -406,7 +406,7 @@ namespace ElneTix
 
             progressoParte.Visible = true;
 
-            bool loadCSVresult = pp.LoadFromCSV(ownerform, CSVStreamReader, encoding, separatorChar, numberOfSemicolon, ref IsForZeroTimestampRecalc, ref dataInizioSessione, ref dataFineSessione, progressoParte);
+            bool loadCSVresult = pp.LoadFromCSV(ownerform, CSVStreamReader, separatorChar, numberOfSemicolon, ref IsForZeroTimestampRecalc, ref dataInizioSessione, ref dataFineSessione, progressoParte);
 
             progressoParte.Visible = false;
 
@@ -537,7 +537,7 @@ namespace ElneTix
             parti = new List<PartClass>();
             PartClass pp = new PartClass(CommonEnums.dataFileTypeEnum.MDF);
 
-            if (pp.LoadFromMDF(ownerform, interactionflag, nomefilemdf) == true)//carica la parte
+            if (pp.LoadFromMDF(ownerform, nomefilemdf) == true)//carica la parte
             {
                 try
                 {

@@ -1,4 +1,4 @@
-namespace ZentaRio
+namespace ElneTix
 {
     /// <summary>
     /// 自定义报警区间

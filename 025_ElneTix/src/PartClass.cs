@@ -1,6 +1,5 @@
 using DevComponents.DotNetBar;
 using DevComponents.DotNetBar.Controls;
-using IxbeLiaLibrary;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -20,7 +19,7 @@ using static Microsoft.VisualBasic.Strings;
 using static CalneZa.CommonModuleAC;
 using static CalneZa.StringModule;
 
-namespace ZentaRio
+namespace ElneTix
 {
     public class PartClass : ICloneable
     {
@@ -95,7 +94,7 @@ namespace ZentaRio
                     double[] timeValues = new double[0]; if (!CanaleTempi[channelIndex].GetValues(ref timeValues))
                     {
                         //Errore in gestione memoria imprevisto
-                        string[] msgArgs = new string[] { }; ProjectLibrary.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
+                        string[] msgArgs = new string[] { }; LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
                         return false;
                     }
                     int timeBytes = 0;
@@ -136,7 +135,7 @@ namespace ZentaRio
                 double[] values = new double[0]; if (!CoordinatePuntiCanale[channelIndex].GetValues(ref values))
                 {
                     //Errore in gestione memoria imprevisto
-                    string[] msgArgs = new string[] { }; ProjectLibrary.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
+                    string[] msgArgs = new string[] { }; LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
                     return false;
                 }
 
@@ -321,7 +320,7 @@ namespace ZentaRio
                 double[] values = new double[0]; if (!CoordinatePuntiCanale[channel].ResizeArray(ref values))
                 {
                     //Errore in gestione memoria imprevisto
-                    string[] msgArgs = new string[] { }; ProjectLibrary.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
+                    string[] msgArgs = new string[] { }; LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
                     return false;
                 }
                 values[0] = 0;
@@ -336,7 +335,7 @@ namespace ZentaRio
                 double[] timeValues = new double[0]; if (!CanaleTempi[channel].ResizeArray(ref timeValues))
                 {
                     //Errore in gestione memoria imprevisto
-                    string[] msgArgs = new string[] { }; ProjectLibrary.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
+                    string[] msgArgs = new string[] { }; LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
                     return false;
                 }
                 timeValues[0] = 0;
@@ -352,7 +351,7 @@ namespace ZentaRio
                 string[] names = loadErrors.ToArray();
                 string message = string.Join("\n", names);
                 string[] msgArgs = new string[] { message };
-                ProjectLibrary.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 65, msgArgs);
+                LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 65, msgArgs);
             }
 
             DataInizioParte = DateTime.Now;
@@ -485,7 +484,7 @@ namespace ZentaRio
                 double[] values = new double[0]; if (!CoordinatePuntiCanale[channel].ResizeArray(ref values))
                 {
                     //Errore in gestione memoria imprevisto
-                    string[] msgArgs = new string[] { }; ProjectLibrary.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
+                    string[] msgArgs = new string[] { }; LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
                     return false;
                 }
                 CoordinatePuntiCanale[channel].SetEnabled(enabled);
@@ -505,7 +504,7 @@ namespace ZentaRio
                     double[] timeValues = new double[0]; if (!timeChannel.ResizeArray(ref timeValues))
                     {
                         //Errore in gestione memoria imprevisto
-                        string[] msgArgs = new string[] { }; ProjectLibrary.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
+                        string[] msgArgs = new string[] { }; LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
                         return false;
                     }
                     for (int sample = 0; sample <= length - 1; sample++)
@@ -524,7 +523,7 @@ namespace ZentaRio
                     else
                     {
                         //Malfunzionamento inaspettato:
-                        string[] msgArgs = new string[] { }; ProjectLibrary.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 64, msgArgs);
+                        string[] msgArgs = new string[] { }; LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 64, msgArgs);
                         result = false;
                         return result;
                     }
@@ -540,7 +539,7 @@ namespace ZentaRio
                     else
                     {
                         //Malfunzionamento inaspettato:
-                        string[] msgArgs = new string[] { }; ProjectLibrary.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 64, msgArgs);
+                        string[] msgArgs = new string[] { }; LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 64, msgArgs);
                         result = false;
                         return result;
                     }
@@ -652,7 +651,7 @@ namespace ZentaRio
                 string[] names = loadErrors.ToArray();
                 string message = string.Join("\n", names);
                 string[] msgArgs = new string[] { message };
-                ProjectLibrary.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 65, msgArgs);
+                LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 65, msgArgs);
             }
 
             //Legge la data e l'ora di inizio zero di questa part
@@ -747,7 +746,7 @@ namespace ZentaRio
             ref bool dataInizioSessioneINOUT_flag, 
             ref DateTime dataInizioSessioneINOUT, 
             ref DateTime dataFineSessioneINOUT, 
-            ProgressBarX progressoParte)
+            ProgressBar progressoParte)
         {
             bool result = false;
 
@@ -805,7 +804,7 @@ namespace ZentaRio
             sr.SetPosition(puntatoreInizioParte);
             while (sr.GetPosition() < puntatoreFineParte)
             {
-                string row = ProjectLibrary.superReadLine(sr, ref bytesRead);
+                string row = StreamStaticClass.superReadLine(sr, ref bytesRead);
 
                 if (scalingEnded)
                 {
@@ -1041,7 +1040,7 @@ namespace ZentaRio
 
                                         //Uno sbalzo così veloce di frequenza di campionamento è sintomatico di
                                         //un errore, elimina il punto corrente
-                                        if (interval < ProjectLibrary.GetTolleranzaTempi())
+                                        if (interval < TimeAndFrequencyStaticClass.GetTolleranzaTempi())
                                         {
                                             recordIndex = recordIndex - 1;
                                             break;
@@ -1243,7 +1242,7 @@ namespace ZentaRio
                             catch
                             {
                                 //Errore in gestione memoria imprevisto
-                                string[] msgArgs = new string[] { }; ProjectLibrary.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
+                                string[] msgArgs = new string[] { }; LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
 
                                 //Chiude e cancella gli stream
                                 CloseAndDeleteTempFiles(tempFiles, writers);
@@ -1522,7 +1521,7 @@ namespace ZentaRio
                 if (!CoordinatePuntiCanale[channel].ResizeArray(ref values))
                 {
                     //Errore in gestione memoria imprevisto
-                    string[] msgArgs = new string[] { }; ProjectLibrary.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
+                    string[] msgArgs = new string[] { }; LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
 
                     //Chiude e cancella gli stream
                     CloseAndDeleteTempFiles(tempFiles, writers);
@@ -1534,7 +1533,7 @@ namespace ZentaRio
                 if (!CanaleTempi[channel].ResizeArray(ref times))
                 {
                     //Errore in gestione memoria imprevisto
-                    string[] msgArgs = new string[] { }; ProjectLibrary.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
+                    string[] msgArgs = new string[] { }; LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
 
                     //Chiude e cancella gli stream
                     CloseAndDeleteTempFiles(tempFiles, writers);
@@ -1574,12 +1573,18 @@ namespace ZentaRio
         {
             InitPart();
         }
+        public PartClass(CommonEnums.dataFileTypeEnum fileType) : this()
+        {
+            dataFileType = fileType;
+        }
+        public CommonEnums.dataFileTypeEnum dataFileType;
+        public int UTCTimeOffsetInMinutes;
         //Reimposta i valori correnti
         public void InitPart()
         {
 
-            bool.TryParse(ProjectLibrary.ApplicationLevelSettingsObj.GetGeneralSetting("AutomaticallyDeleteDuplicateChannels", bool.TrueString).settingValue, out autoDeleteDuplicateChannels);
-            bool.TryParse(ProjectLibrary.ApplicationLevelSettingsObj.GetGeneralSetting("AskTheUserWhetherToShowDuplicateChannels", bool.FalseString).settingValue, out askShowDuplicateChannels);
+            bool.TryParse(SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("AutomaticallyDeleteDuplicateChannels", bool.TrueString).settingValue, out autoDeleteDuplicateChannels);
+            bool.TryParse(SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("AskTheUserWhetherToShowDuplicateChannels", bool.FalseString).settingValue, out askShowDuplicateChannels);
             
 
             AverageSamplingRate = 0;
@@ -1789,7 +1794,7 @@ namespace ZentaRio
             //Utilizza l'EXE del mdf manager per effettuare il caricamento
             MDFReaderEXEWrapperCClass ob = new MDFReaderEXEWrapperCClass();
 
-            int gs = 0;
+            MDFReader34.MDFReadError gs = 0;
             string des = "";
             CommonStructures.eventTimes[] triggers = new CommonStructures.eventTimes[0];
 
@@ -1797,7 +1802,7 @@ namespace ZentaRio
             Stopwatch sw = new Stopwatch();
             sw.Restart();
 
-            bool caricato = ob.WelneRex3LoadMDF34Part(ProjectLibrary.currentProcessPID,
+            bool caricato = ob.WelneRex3LoadMDF34BalancedPart(
                 name, ref Duration,
                 ref CoordinatePuntiCanale,
                 ref CanaleTempi,
@@ -1811,7 +1816,7 @@ namespace ZentaRio
             if (!caricato)
             {
                 string[] dd = new string[] { des, gs.ToString() };
-                ProjectLibrary.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 66, dd);
+                LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 66, dd);
             }
 
 
@@ -1836,7 +1841,7 @@ namespace ZentaRio
         }
 
 
-        public bool LoadFromCSV(Form ownerform, StreamReader CVSStreamReader, char separator, int averageLineLength, ref bool dataInizioSessioneINOUT_flag, ref DateTime dataInizioSessioneINOUT, ref DateTime dataFineSessioneINOUT, ProgressBarX progressoParte)
+        public bool LoadFromCSV(Form ownerform, StreamReader CVSStreamReader, char separator, int averageLineLength, ref bool dataInizioSessioneINOUT_flag, ref DateTime dataInizioSessioneINOUT, ref DateTime dataFineSessioneINOUT, ProgressBar progressoParte)
         {
             bool result = false;
 
@@ -1896,17 +1901,17 @@ namespace ZentaRio
             CVSStreamReader.SetPosition(0);
             while (CVSStreamReader.Peek() >= 0)
             {
-                string headerRow = ProjectLibrary.superReadLine(CVSStreamReader, ref bytesRead);
+                string headerRow = StreamStaticClass.superReadLine(CVSStreamReader, ref bytesRead);
                 headerRow = headerRow.Trim(separator);
                 int headerParts = RicavaNumeroPartiArrayDaSeparatore(headerRow, separator);
                 fields = new string[headerParts];
                 RicavaArrayDaSeparatore(headerRow, separator, headerParts, ref fields);
 
 
-                frmListaStringhePlain selector = new frmListaStringhePlain();
+                FrmListaStringhePlain selector = new FrmListaStringhePlain();
 
                 //Carica la lingua
-                ProjectLibrary.MacroCaricaLinguaForm(selector, "frmListaStringhePlain", false);
+                LanguageAndUIStaticClass.MacroCaricaLinguaForm(selector, "frmListaStringhePlain", false);
 
                 selector.SearchVisible = true;
                 selector.My_MultiSelectFlag = false;
@@ -1916,9 +1921,9 @@ namespace ZentaRio
                 selector.My_List = new DataTable();
                 selector.My_Rowfilter = "";
 
-                selector.My_List.Columns.Add(ProjectLibrary.MacroAggiungiCampo("TimeColumnName", 10));
+                selector.My_List.Columns.Add(LanguageAndUIStaticClass.MacroAggiungiCampo("TimeColumnName", 10));
 
-                selector.Text = ProjectLibrary.VoceDiDatabaseMenu("Interface", "TimeColumnSelector_Title");
+                selector.Text = LanguageAndUIStaticClass.VoceDiDatabaseMenu("Interface", "TimeColumnSelector_Title");
 
                 for (int column = 0; column <= fields.Length - 1; column++)
                 {
@@ -1932,7 +1937,7 @@ namespace ZentaRio
                 selector.My_ColumnNamesToShowInTheVariableList = new string[1, 2];
 
                 selector.My_ColumnNamesToShowInTheVariableList[0, 0] = "TimeColumnName";
-                selector.My_ColumnNamesToShowInTheVariableList[0, 1] = ProjectLibrary.VoceDiDatabaseMenu("Interface", "TimeColumnSelector_columnName");
+                selector.My_ColumnNamesToShowInTheVariableList[0, 1] = LanguageAndUIStaticClass.VoceDiDatabaseMenu("Interface", "TimeColumnSelector_columnName");
                 selector.CaricaValori();
 
                 selector.ShowDialog(ownerform);
@@ -1961,7 +1966,7 @@ namespace ZentaRio
 
             while (CVSStreamReader.Peek() >= 0)
             {
-                string row = ProjectLibrary.superReadLine(CVSStreamReader, ref bytesRead);
+                string row = StreamStaticClass.superReadLine(CVSStreamReader, ref bytesRead);
                 //Legge i dati
                 if (headerRead && !string.IsNullOrEmpty(row))
                 {
@@ -2180,7 +2185,7 @@ namespace ZentaRio
 
                             //Uno sbalzo così veloce di frequenza di campionamento è sintomatico di
                             //un errore, elimina il punto corrente
-                            if (interval < ProjectLibrary.GetTolleranzaTempi())
+                            if (interval < TimeAndFrequencyStaticClass.GetTolleranzaTempi())
                             {
                                 recordIndex = recordIndex - 1;
                                 validSample = false;
@@ -2425,7 +2430,7 @@ namespace ZentaRio
                     catch
                     {
                         //Errore in gestione memoria imprevisto
-                        string[] msgArgs = new string[] { }; ProjectLibrary.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
+                        string[] msgArgs = new string[] { }; LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
 
                         //Chiude e cancella gli stream
                         CloseAndDeleteTempFiles(tempFiles, writers);
@@ -2513,7 +2518,7 @@ namespace ZentaRio
                 if (!CoordinatePuntiCanale[channel].ResizeArray(ref values))
                 {
                     //Errore in gestione memoria imprevisto
-                    string[] msgArgs = new string[] { }; ProjectLibrary.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
+                    string[] msgArgs = new string[] { }; LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
 
                     //Chiude e cancella gli stream
                     CloseAndDeleteTempFiles(tempFiles, writers);
@@ -2525,7 +2530,7 @@ namespace ZentaRio
                 if (!CanaleTempi[channel].ResizeArray(ref times))
                 {
                     //Errore in gestione memoria imprevisto
-                    string[] msgArgs = new string[] { }; ProjectLibrary.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
+                    string[] msgArgs = new string[] { }; LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 63, msgArgs);
 
                     //Chiude e cancella gli stream
                     CloseAndDeleteTempFiles(tempFiles, writers);
@@ -2776,11 +2781,11 @@ namespace ZentaRio
                     {
                         Array.Resize(ref str, 1);
                         str[0] = partindex.ToString();
-                        rsp = ProjectLibrary.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.YesNo, 68, str);
+                        rsp = LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.YesNo, 68, str);
                     }
                     else
                     {
-                        rsp = ProjectLibrary.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.YesNo, 61, str);
+                        rsp = LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.YesNo, 61, str);
                     }
 
                     showoptions = (rsp == MsgBoxResult.Yes);
@@ -2892,7 +2897,7 @@ namespace ZentaRio
             }
 
             string[] tmp = null;
-            if (ProjectLibrary.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.YesNo, 67, tmp) == MsgBoxResult.No)
+            if (LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.YesNo, 67, tmp) == MsgBoxResult.No)
             {
                 //Lascia i nomi duplicati
                 return;
@@ -2949,7 +2954,7 @@ namespace ZentaRio
             string mystr = "";
 
             string[] str = new string[] { };
-            mystr = mystr + ProjectLibrary.VoceDiDatabaseMenu("MsgBox", "MSG62", str);
+            mystr = mystr + LanguageAndUIStaticClass.VoceDiDatabaseMenu("MsgBox", "MSG62", str);
             mystr = mystr + "\n";
             string oldname = "";
             for (int r = 0; r <= st.Rows.Count - 1; r++)
@@ -2980,7 +2985,7 @@ namespace ZentaRio
                 mystr = mystr + "(" + targetindex.ToString() + ") " + tn + scals + mm + "\n";
                 oldname = tn;
             }
-            ProjectLibrary.MostraStringaInNotePad(mystr);
+            LanguageAndUIStaticClass.MostraStringaInApplicazioneTxtDiDefault(mystr);
         }
 
         //Conta le parti di una stringa divise dal separatore
@@ -3034,7 +3039,7 @@ namespace ZentaRio
         //Libera le risorse dei canali
         public void Clean()
         {
-            ProjectLibrary.ResetTolleranzaTempi();
+            TimeAndFrequencyStaticClass.ResetTolleranzaTempi();
             foreach (MemoryBasedChannel canale in CanaleTempi)
             {
                 canale.Clean();
@@ -3047,5 +3052,17 @@ namespace ZentaRio
 
         private bool autoDeleteDuplicateChannels;
         private bool askShowDuplicateChannels;
+
+        /// <summary>
+        /// TDMS (LabVIEW) logs: no reader for them is part of the suite, so loading one fails with
+        /// error 1 and says so.
+        /// </summary>
+        public bool LoadFromTDMS(Form ownerform, bool interactionflag, string fileName, int maxSegmentCount, out DateTime dataStart, out int errorCode, out string errorString)
+        {
+            dataStart = DateTime.Now;
+            errorCode = 1;
+            errorString = "TDMS: " + fileName;
+            return false;
+        }
     }
 }
