@@ -131,5 +131,39 @@ namespace ElneTix
                 return true;
             }
         }
+    
+
+        // The names the oscilloscope (033) calls.
+        public static string AppTitle = "";
+
+        public static int Selected_Language
+        {
+            get { return GetSelectedLanguage(); }
+        }
+
+        /// <summary>A language index, or -1 for the one in the registry.</summary>
+        public static void IndividuaLingua(int language)
+        {
+            Load();
+            if (language >= 0) linguaSel = "L" + language;
+        }
+
+        /// <summary>Takes the program's own menu file (lang\name.SDBX) as the application menu.</summary>
+        public static void InizializzaDizionario(string menuName)
+        {
+            Load();
+            applicationMenu = new DataSet();
+            EvneZa.CaricaFileMenu(menuName, ref applicationMenu);
+        }
+
+        public static string TranslationBaseOnInterfaceTable(string id)
+        {
+            return Tr(id);
+        }
+
+        public static string tooltip_tr(string id)
+        {
+            return Tooltip_tr(id);
+        }
     }
 }

@@ -11,7 +11,7 @@ using System.Xml;
 
 namespace EvteLio
 {
-    public partial class FrmMDI : Form
+    public partial class MainForm : Form
     {
         private void SaveConfiguration()
         {

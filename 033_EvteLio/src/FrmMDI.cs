@@ -17,18 +17,18 @@ using System.Runtime.CompilerServices;
 
 namespace EvteLio
 {
-    public partial class FrmMDI : Form
+    public partial class MainForm : Form
 	{
 		private bool isAcquiring;
 		private bool isReady;
 		private float screenMultiplier;
-		private FrmMDI.UpdateUiDelegate updateCallback;
+		private MainForm.UpdateUiDelegate updateCallback;
 		private ulong sampleCounter;
 		private bool isReading;
 		private System.Diagnostics.Stopwatch stopwatch;
 		private ulong lastSampleCounter;
 		private bool stopRequested;
-		private List<FrmMDI.ChannelEntry> channelEntries;
+		private List<MainForm.ChannelEntry> channelEntries;
 		private Dictionary<string, bool> channelVisibility;
 		private bool isPaused;
 		private bool isLoading;
@@ -40,7 +40,7 @@ namespace EvteLio
 		private System.Drawing.Color gridColor;
 		private bool autoScaleX;
 		private bool autoScaleY;
-		private FrmMDI.ChartSettings chartSettings;
+		private MainForm.ChartSettings chartSettings;
 		private bool isRecording;
 		private System.Windows.Forms.ProgressBar progressBar;
 		private ZentaRio.EFIChart chart;
@@ -228,7 +228,7 @@ namespace EvteLio
 		/// filling combo boxes and applying the configuration during start-up does not fire the
 		/// change handlers.
 		/// </summary>
-		public FrmMDI()
+		public MainForm()
 		{
 			
 			// Starts at 1 so the field holds a neutral scale until the real screen-based value is

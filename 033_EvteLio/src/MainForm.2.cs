@@ -345,7 +345,7 @@ namespace EvteLio
             }
             // Convert.ToInt32 throws FormatException if any of these three texts is empty or not a
             // whole number.
-            ProjectLibrary.MyOscilloscope.SendPeriodAndDataBufferUsage(Convert.ToInt32(this.timeBaseUnitItem.Text), Convert.ToInt32(this.modeItem.Text), Convert.ToInt32(this.UpDownDataBufferUsage.Text));
+            ProjectLibrary.MyOscilloscope.SendPeriodAndDataBufferUsage(Convert.ToInt32(this.timeBaseUnitItem.Text), Convert.ToInt32(this.modeItem.Text), Convert.ToInt32(this.itemLabelPostTrigger.Text));
             // Each send runs only if the one before it succeeded: trigger first, then period and
             // buffer usage, then the channel list.
             if (!ProjectLibrary.MyOscilloscope.SendAcquiredChannelsList())

@@ -881,7 +881,7 @@ namespace EvteLio
 			if (File.Exists(Path.Combine(rawDataRoot, "WelneRex.exe")))
 			{
 				CalneZa.ProcessAndWindowModule.ExecProcess(Path.Combine(rawDataRoot,
-				 "WelneRex.exe", fileName), "", false);
+				 "WelneRex.exe"), "\"" + fileName + "\"", false);
 
 			}
 		}

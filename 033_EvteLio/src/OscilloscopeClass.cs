@@ -5,7 +5,7 @@ using System.Globalization;
 using ElneTix;
 using GallaNor;
 using CalneZa;
-using static ProjectLibrary;
+using static EvteLio.ProjectLibrary;
 
 namespace EvteLio
 {
@@ -190,12 +190,12 @@ namespace EvteLio
 					double ScaleG2 = Convert.ToDouble(tr[0]["G2"], CultureInfo.InvariantCulture);
 					double ScaleO2 = Convert.ToDouble(tr[0]["O2"], CultureInfo.InvariantCulture);
 					double ScaleG3 = 1;
-					if (MyOscilloscope.currentEctDeviceScalingTable.Columns.Contains("G3)"))
+					if (MyOscilloscope.currentEctDeviceScalingTable.Columns.Contains("G3"))
 					{
 						ScaleG3 = Convert.ToDouble(tr[0]["G3"], CultureInfo.InvariantCulture);
 					}
 					double ScaleO3 = 0;
-					if (MyOscilloscope.currentEctDeviceScalingTable.Columns.Contains("O3)"))
+					if (MyOscilloscope.currentEctDeviceScalingTable.Columns.Contains("O3"))
 					{
 						ScaleO3 = Convert.ToDouble(tr[0]["O3"], CultureInfo.InvariantCulture);
 					}

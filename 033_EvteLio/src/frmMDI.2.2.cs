@@ -14,7 +14,7 @@ using DevComponents.DotNetBar.SuperGrid;
 
 namespace EvteLio
 {
-    public partial class frmMDI : Form
+    public partial class MainForm : Form
     {
         private void ExportCsvMenuItem_Click(object sender, EventArgs e)
         {

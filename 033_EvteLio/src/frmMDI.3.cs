@@ -14,7 +14,7 @@ using System.Xml;
 
 namespace EvteLio
 {
-  public partial class frmMDI : Form
+  public partial class MainForm : Form
   {
   
     /// <summary>
@@ -332,7 +332,7 @@ namespace EvteLio
           // remaining exports.
           try
           {
-            frmMDI.wtYbPLm6YdRlrfLShFFx recording = kM6mr7ESv1o[i];
+            MainForm.wtYbPLm6YdRlrfLShFFx recording = kM6mr7ESv1o[i];
             // The recording must be loaded before exporting, because the export writes whatever
             // the chart currently holds.
             ARamr8rZRSo(recording);
@@ -367,7 +367,7 @@ namespace EvteLio
         // export.
         if (activeIndex > -1)
         {
-          frmMDI.wtYbPLm6YdRlrfLShFFx activeRecording = kM6mr7ESv1o[activeIndex];
+          MainForm.wtYbPLm6YdRlrfLShFFx activeRecording = kM6mr7ESv1o[activeIndex];
           ARamr8rZRSo(activeRecording);
         }
 
@@ -402,14 +402,5 @@ namespace EvteLio
       return string.Concat(text.Split(Path.GetInvalidFileNameChars()));
     }
 
-    protected override void Dispose(bool disposing)
-    {
-      // That object is disposed only on an explicit dispose, not during finalization.
-      if (disposing && vg4mZtvKNf9 != null)
-      {
-        vg4mZtvKNf9.Dispose();
-      }
-      base.Dispose(disposing);
-    }
   }
 }

@@ -5,7 +5,7 @@ using System.Windows.Forms;
 
 namespace EvteLio
 {
-   public partial class frmMDI : Form
+   public partial class MainForm : Form
    {
       /// <summary>
       /// Controls are added Fill-first, because WinForms docks the last-added control first.
@@ -13,7 +13,7 @@ namespace EvteLio
       private void InitializeComponent()
       {
          this.components = new System.ComponentModel.Container();
-         System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(frmMDI));
+         System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(MainForm));
          this.comboItem1 = new DevComponents.Editors.ComboItem();
          this.comboItem2 = new DevComponents.Editors.ComboItem();
          this.comboItem3 = new DevComponents.Editors.ComboItem();

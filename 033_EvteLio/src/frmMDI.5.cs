@@ -9,7 +9,7 @@ using Microsoft.Win32;
 
 namespace EvteLio
 {
-	public partial class frmMDI : System.Windows.Forms.Form
+	public partial class MainForm : System.Windows.Forms.Form
 	{
 		#region Private Data Types
 

@@ -17,7 +17,7 @@ using System.Windows.Forms;
 
 namespace EvteLio
 {
-	public partial class frmMDI : Form
+	public partial class MainForm : Form
 	{
 		private void RenameItemAndTooltipText()
 		{

@@ -21,7 +21,7 @@ namespace OscilloscopeLauncher
 			// The DPI-awareness call is made only when the Windows major version is 6 or above.
 			if (Environment.OSVersion.Version.Major >= 6)
 			{
-				dpi.SetProcessDPIAware();
+				Dpi.SetProcessDPIAware();
 			}
 			Application.EnableVisualStyles();
 			Application.SetCompatibleTextRenderingDefault(false);
