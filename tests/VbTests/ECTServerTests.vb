@@ -23,6 +23,10 @@ Public Class ECTServerTests
         RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", If(_oldPath, ""))
         Environment.CurrentDirectory = _oldDir
         Directory.Delete(_data, True)
+        ' ECT's client channel of the device-database server lives in the program's process; the
+        ' main menu's tests, in this same process, register that name again.
+        Dim channel = Runtime.Remoting.Channels.ChannelServices.GetChannel("EFIECTXMLClient")
+        If channel IsNot Nothing Then Runtime.Remoting.Channels.ChannelServices.UnregisterChannel(channel)
     End Sub
 
     Private Shared Function Table(ds As DataSet, name As String, ParamArray columns() As String) As DataTable
