@@ -3,7 +3,7 @@ using System;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Windows.Forms;
-using ValnoTix.Types;
+using static ValnoTix.Types;
 
 namespace ZentaRio
 {

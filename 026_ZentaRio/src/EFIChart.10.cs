@@ -11,7 +11,6 @@ using System.Text.RegularExpressions;
 using Microsoft.VisualBasic;
 using CalneZa;
 using ElneTix;
-using AlsaVo;
 using Arction.WinForms.Charting;
 using Arction.WinForms.Charting.Axes;
 using Arction.WinForms.Charting.Views.ViewXY;

@@ -7,7 +7,6 @@ using Arction.WinForms.Charting;
 using Arction.WinForms.Charting.Axes;
 using Microsoft.VisualBasic;
 using CalneZa;
-using ECTChartLibrary;
 using ElneTix;
 using System.IO;
 using DataSetWrappers;

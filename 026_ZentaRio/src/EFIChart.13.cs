@@ -1,6 +1,5 @@
 using System.Windows.Forms;
 
-using ECTChartLibrary;
 
 using ElneTix;
 

@@ -12,7 +12,6 @@ using Arction.WinForms.Charting.Axes;
 using Arction.WinForms.Charting.Titles;
 using Arction.WinForms.Charting.Views.ViewXY;
 using ElneTix;
-using ECTChartLibrary;
 using CalneZa;
 using ECTSCLibrary2;
 using Microsoft.VisualBasic;

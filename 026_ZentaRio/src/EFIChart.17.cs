@@ -9,8 +9,8 @@ using System.Windows.Forms;
 using DevComponents.DotNetBar;
 using ElneTix;
 using CalneZa;
-using ElneTix.CommonEnums;
-using ElneTix.CommonStructures;
+using static ElneTix.CommonEnums;
+using static ElneTix.CommonStructures;
 using DevComponents.DotNetBar.Controls;
 using DataSetWrappers;
 

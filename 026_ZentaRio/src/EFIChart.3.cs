@@ -1,5 +1,4 @@
 using CalneZa;
-using BRISATIXChartLibrary;
 using ElneTix;
 using System;
 using System.Drawing;

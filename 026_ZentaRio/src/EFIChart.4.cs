@@ -16,7 +16,6 @@ using DevComponents.DotNetBar.Data;
 using DevComponents.DotNetBar.Menus;
 using ElneTix;
 using ZentaRio;
-using ECTChartLibrary;
 using CalneZa;
 using ECTSCLibrary2;
 using Microsoft.VisualBasic;

@@ -6,7 +6,6 @@ namespace ZentaRio
     using Arction.WinForms.Charting.SeriesXY;
     using Arction.WinForms.Charting.Views.ViewXY;
     using ElneTix;
-    using BRISATIXChartLibrary;
     using CalneZa;
     using ECTSCLibrary2;
     using Microsoft.VisualBasic;

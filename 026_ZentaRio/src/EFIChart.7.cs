@@ -3,7 +3,6 @@ using Arction.WinForms.Charting.Axes;
 using Arction.WinForms.Charting.SeriesXY;
 using Arction.WinForms.Charting.Views.ViewXY;
 using ElneTix;
-using IxbeLiaLibrary;
 using CalneZa;
 using System;
 using System.Collections.Generic;

@@ -6,6 +6,7 @@ using System.Windows.Forms;
 using Arction.WinForms.Charting;
 using DevComponents.DotNetBar;
 using CalneZa;
+using DorroLio;
 using ElneTix;
 using DataSetWrappers;
 

@@ -14,7 +14,6 @@ using ValnoTix;
 using ElneTix;
 using CalneZa;
 using RemotableChartValueGetSetInterface;
-using ECTChartLibrary;
 
 namespace ZentaRio
 {

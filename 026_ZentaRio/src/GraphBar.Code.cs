@@ -1,7 +1,4 @@
-using BridgeTempMemberClasses;
 
-using ChartCommon.Models;
-using ChartCommon;
 using Arction.WinForms;
 using Arction.WinForms.Charting;
 using Arction.WinForms.Charting.Annotations;
@@ -16,9 +13,6 @@ using Arction.WinForms.Charting.Views.ViewXYZ;
 
 using DevComponents.DotNetBar;
 using ElneTix;
-using ZentaRio.Taskbar;
-using IxbeLiaLibrary;
-using GardeVelLibrary;
 
 using System.Drawing;
 using System.Drawing.Printing;
@@ -28,7 +22,6 @@ using System.Security.Cryptography;
 using System.Security.Principal;
 using System.Windows.Forms;
 using System.IO.Compression;
-using static ZentaRio.GraphBar;
 
 namespace ZentaRio {
     /// <summary>

@@ -1,5 +1,6 @@
 using System;
 using CalneZa;
+using DorroLio;
 using RemotableChartValueGetSetInterface;
 
 namespace ZentaRio;

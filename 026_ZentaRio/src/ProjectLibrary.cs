@@ -5,6 +5,7 @@ using System.Text;
 using System.Windows.Forms;
 using ElneTix;
 using CalneZa;
+using DorroLio;
 using RemotableChartValueGetSetInterface;
 
 namespace ZentaRio;
