@@ -36,7 +36,7 @@ namespace ElneTix
                 var enc = Encoding.GetEncoding(1252);
                 using (var w = new BinaryWriter(new FileStream(fileName, FileMode.Create, FileAccess.Write), enc))
                 {
-                    Action<string, int> text = (s, n) => { byte[] b = new byte[n]; enc.GetBytes(s ?? "", 0, Math.Min((s ?? "").Length, n - 1), b, 0); w.Write(b); };
+                    Action<string, int> text = (s, n) => { byte[] b = new byte[n]; enc.GetBytes(s ?? "", 0, Math.Min((s ?? "").Length, n), b, 0); w.Write(b); };
                     // identification block
                     text("MDF", 8); text("3.30", 8); text("WelneRex", 8);
                     w.Write((ushort)0); w.Write((ushort)0); w.Write((ushort)330); w.Write((ushort)1252); w.Write(new byte[32]);

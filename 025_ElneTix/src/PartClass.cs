@@ -1788,7 +1788,7 @@ namespace ElneTix
             Channels.Columns.Add(c);
         }
 
-        public bool LoadFromMDF(Form ownerform, string name)
+        public bool LoadFromMDF(Form ownerform, bool interactionflag, string name)
         {
 
             //Utilizza l'EXE del mdf manager per effettuare il caricamento
@@ -1813,7 +1813,7 @@ namespace ElneTix
                 ref gs, ref des);
             sw.Stop();
 
-            if (!caricato)
+            if (!caricato && interactionflag)
             {
                 string[] dd = new string[] { des, gs.ToString() };
                 LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 66, dd);

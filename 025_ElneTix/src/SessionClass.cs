@@ -537,7 +537,7 @@ namespace ElneTix
             parti = new List<PartClass>();
             PartClass pp = new PartClass(CommonEnums.dataFileTypeEnum.MDF);
 
-            if (pp.LoadFromMDF(ownerform, nomefilemdf) == true)//carica la parte
+            if (pp.LoadFromMDF(ownerform, interactionflag, nomefilemdf) == true)//carica la parte
             {
                 try
                 {
