@@ -73,14 +73,14 @@ namespace ElneTix
             return EvneZa.GetMenuItem(GetApplicationMenu(), "CmdOpenFile", GetLinguaSel(), id, idDefault, null, ref found);
         }
 
-        public static MsgBoxResult Filtered_Gestione_MsgBox(Form owner, MsgBoxStyle style, short id, string[] arg)
+        public static MsgBoxResult Filtered_Gestione_MsgBox(Form owner, MsgBoxStyle style, int id, string[] arg)
         {
-            return FormAndControlModule.Gestione_MsgBox(owner, Application.ProductName, GetApplicationMenu(), GetCommonMenu(), GetLinguaSel(), style, id, arg);
+            return FormAndControlModule.Gestione_MsgBox(owner, Application.ProductName, GetApplicationMenu(), GetCommonMenu(), GetLinguaSel(), style, (short)id, arg);
         }
 
-        public static string Filtered_Gestione_InputBox(Form owner, short id, string[] arg, string defaultValue, string goodkey, ref bool cancel, bool parolaMode)
+        public static string Filtered_Gestione_InputBox(Form owner, int id, string[] arg, string defaultValue, string goodkey, ref bool cancel, bool parolaMode)
         {
-            return FormAndControlModule.Gestione_InputBox(owner, Application.ProductName, GetApplicationMenu(), GetCommonMenu(), GetLinguaSel(), id, arg, defaultValue, goodkey, ref cancel, parolaMode).Trim();
+            return FormAndControlModule.Gestione_InputBox(owner, Application.ProductName, GetApplicationMenu(), GetCommonMenu(), GetLinguaSel(), (short)id, arg, defaultValue, goodkey, ref cancel, parolaMode).Trim();
         }
 
         /// <summary>Puts the texts of form name on the form and its controls, and scales its fonts.</summary>
@@ -89,12 +89,6 @@ namespace ElneTix
             string title = EvneZa.Carico_lingua_form(GetApplicationMenu(), GetLinguaSel(), form, name, doNotChangeFont);
             if (title != "") form.Text = title;
             if (multiplier != 1f) form.Font = new Font(form.Font.FontFamily, form.Font.Size * multiplier);
-        }
-
-        /// <summary>A column of a list form (FrmListaStringhePlain) of the given database type code.</summary>
-        public static DataColumn MacroAggiungiCampo(string name, int typeCode)
-        {
-            return CommonModuleAC.AggiungiCampo(name, typeCode);
         }
 
         /// <summary>Writes the text to a temporary .txt file and opens it with the default text program.</summary>

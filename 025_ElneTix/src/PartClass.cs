@@ -1575,9 +1575,9 @@ namespace ElneTix
         }
         public PartClass(CommonEnums.dataFileTypeEnum fileType) : this()
         {
-            dataFileType = fileType;
+            DataFileType = fileType;
         }
-        public CommonEnums.dataFileTypeEnum dataFileType;
+        public CommonEnums.dataFileTypeEnum DataFileType;
         public int UTCTimeOffsetInMinutes;
         //Reimposta i valori correnti
         public void InitPart()
@@ -1921,7 +1921,7 @@ namespace ElneTix
                 selector.My_List = new DataTable();
                 selector.My_Rowfilter = "";
 
-                selector.My_List.Columns.Add(LanguageAndUIStaticClass.MacroAggiungiCampo("TimeColumnName", 10));
+                selector.My_List.Columns.Add(DatasetStaticClass.MacroAggiungiCampo("TimeColumnName", 10));
 
                 selector.Text = LanguageAndUIStaticClass.VoceDiDatabaseMenu("Interface", "TimeColumnSelector_Title");
 

@@ -8,7 +8,7 @@ namespace ElneTix
     /// </summary>
     public static class TimeAndFrequencyStaticClass
     {
-        public static int tolleranzaTempiCifre = 6;
+        public static short tolleranzaTempiCifre = 6;
         public static double MaxFrequency = 0;
 
         public static double GetTolleranzaTempi()

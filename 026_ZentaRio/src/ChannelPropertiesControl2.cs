@@ -117,23 +117,23 @@ namespace ZentaRio
 
             // The dictionary keys 0 to 7 are the item ids that every ChangeItem call in this class
             // uses, so renumbering here means changing each setter and Clear method too.
-            propertyItems1.Add(0, new propertyItem("ChannelIsVisible", LanguageAndUIStaticClass.Tr("Column_Visible"), PROPERTYCONTROL_ITEMTYPE.CHECKBOX, null,
+            propertyItems1.Add(0, new propertyItem("ChannelIsVisible", LanguageAndUIStaticClass.Tr("Column_Visible"), PROPERTYCONTROL_ITEMTYPE.THREESTATECHECKBOX, null,
                 CheckState.Unchecked, null, true, true, Color.Empty, Color.Empty, -1, double.NaN, double.NaN, "", false));
-            propertyItems1.Add(1, new propertyItem("AxisIsVisible", LanguageAndUIStaticClass.Tr("AxisIsVisible"), PROPERTYCONTROL_ITEMTYPE.CHECKBOX, null,
+            propertyItems1.Add(1, new propertyItem("AxisIsVisible", LanguageAndUIStaticClass.Tr("AxisIsVisible"), PROPERTYCONTROL_ITEMTYPE.THREESTATECHECKBOX, null,
                 CheckState.Unchecked, null, true, true, Color.Empty, Color.Empty, -1, double.NaN, double.NaN, "", false));
-            propertyItems1.Add(2, new propertyItem("Minimum_YAxis", LanguageAndUIStaticClass.Tr("Minimum_YAxis"), PROPERTYCONTROL_ITEMTYPE.TEXTFIELD, null,
+            propertyItems1.Add(2, new propertyItem("Minimum_YAxis", LanguageAndUIStaticClass.Tr("Minimum_YAxis"), PROPERTYCONTROL_ITEMTYPE.TEXT, null,
                 null, null, true, true, Color.Empty, Color.Empty, -1, double.NaN, double.NaN, "", false));
-            propertyItems1.Add(3, new propertyItem("Maximum_YAxis", LanguageAndUIStaticClass.Tr("Maximum_YAxis"), PROPERTYCONTROL_ITEMTYPE.TEXTFIELD, null,
+            propertyItems1.Add(3, new propertyItem("Maximum_YAxis", LanguageAndUIStaticClass.Tr("Maximum_YAxis"), PROPERTYCONTROL_ITEMTYPE.TEXT, null,
                 null, null, true, true, Color.Empty, Color.Empty, -1, double.NaN, double.NaN, "", false));
-            propertyItems1.Add(4, new propertyItem("FormatValue", LanguageAndUIStaticClass.Tr("Format"), PROPERTYCONTROL_ITEMTYPE.TEXTFIELD, null,
+            propertyItems1.Add(4, new propertyItem("FormatValue", LanguageAndUIStaticClass.Tr("Format"), PROPERTYCONTROL_ITEMTYPE.TEXT, null,
                 null, null, true, true, Color.Empty, Color.Empty, -1, double.NaN, double.NaN, "", false));
             // Segment reuses the 1 to 5 list, but the SegmentValue setter accepts any value of 1
             // or more, so it can write a value that is not in this list.
-            propertyItems1.Add(5, new propertyItem("Segment", LanguageAndUIStaticClass.Tr("Segment"), PROPERTYCONTROL_ITEMTYPE.COMBOFIELD, null,
+            propertyItems1.Add(5, new propertyItem("Segment", LanguageAndUIStaticClass.Tr("Segment"), PROPERTYCONTROL_ITEMTYPE.COMBOBOX, null,
                 null, items0, true, true, Color.Empty, Color.Empty, -1, double.NaN, double.NaN, "", false));
-            propertyItems1.Add(6, new propertyItem("Thickness", LanguageAndUIStaticClass.Tr("Thickness"), PROPERTYCONTROL_ITEMTYPE.COMBOFIELD, null,
+            propertyItems1.Add(6, new propertyItem("Thickness", LanguageAndUIStaticClass.Tr("Thickness"), PROPERTYCONTROL_ITEMTYPE.COMBOBOX, null,
                 null, items1, true, true, Color.Empty, Color.Empty, -1, double.NaN, double.NaN, "", false));
-            propertyItems1.Add(7, new propertyItem("LineType", LanguageAndUIStaticClass.Tr("LineType"), PROPERTYCONTROL_ITEMTYPE.COMBOFIELD, null,
+            propertyItems1.Add(7, new propertyItem("LineType", LanguageAndUIStaticClass.Tr("LineType"), PROPERTYCONTROL_ITEMTYPE.COMBOBOX, null,
                 null, items2, true, true, Color.Empty, Color.Empty, -1, double.NaN, double.NaN, "", false));
 
 
@@ -166,7 +166,7 @@ namespace ZentaRio
             string parField = "";
             object parController = null;
 
-            classIn.GetLatestEventAttributes(ref parId, ref parGroup, ref parItemId, ref parItem, ref parValue, ref parField, ref parController);
+            classIn.GetLatestEventAttributes(out parId, out parGroup, out parItemId, out parItem, out parValue, out parField, out parController);
 
             // Items with an empty name or disabled items are ignored.
             if ((parItem.Name != "") && (parItem.Enabled == true))
@@ -175,7 +175,7 @@ namespace ZentaRio
 
                 switch (propertyItemType)
                 {
-                    case PROPERTYCONTROL_ITEMTYPE.TEXTFIELD:
+                    case PROPERTYCONTROL_ITEMTYPE.TEXT:
                         {
                             switch (parItem.Name)
                             {
@@ -213,7 +213,7 @@ namespace ZentaRio
 
                             break;
                         }
-                    case PROPERTYCONTROL_ITEMTYPE.COMBOFIELD:
+                    case PROPERTYCONTROL_ITEMTYPE.COMBOBOX:
                         {
                             switch (parItem.Name)
                             {
@@ -248,7 +248,7 @@ namespace ZentaRio
 
                             break;
                         }
-                    case PROPERTYCONTROL_ITEMTYPE.CHECKBOX:
+                    case PROPERTYCONTROL_ITEMTYPE.THREESTATECHECKBOX:
                         {
                             switch (parItem.Name)
                             {

@@ -542,7 +542,7 @@ namespace ZentaRio
             }
             // ===========================
             RefreshLayoutControls();
-            ApplyChannelGridSplitPosition(ChannelGridAndChartSplitAutoPosition);
+            FitSplitterToGridColumns(ChannelGridAndChartSplitAutoPosition);
             this.Enabled = true;
         }
 

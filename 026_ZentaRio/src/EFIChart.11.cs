@@ -516,7 +516,7 @@ namespace ZentaRio
             {
                 if (SeriesData.GetSide(_GUID) == _Side)
                 {
-                    OffsetSeriesXValues(_GUID, _OffsetAdded);
+                    ShiftSeriesXValues(_GUID, _OffsetAdded);
                 }
             }
 
@@ -992,7 +992,7 @@ namespace ZentaRio
                 LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerForm, MsgBoxStyle.OkOnly, 40, _MessageParams);
             }
 
-            switch (C_FixedChart())
+            switch (ExportToEBLFile())
             {
                 case MsgBoxResult.Ok:
                     {

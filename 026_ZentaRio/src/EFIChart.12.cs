@@ -641,7 +641,7 @@ namespace ZentaRio {
             tG4O3zBcO5s.Public_MinimumValue_ValueChanged -= new System.EventHandler(this.OnMinimumChanged);
             tG4O3zBcO5s.Public_MaximumValue_ValueChanged -= new System.EventHandler(this.OnMaximumChanged);
             tG4O3zBcO5s.Public_FormatValue_TextChanged -= new System.EventHandler(this.OnFormatChanged);
-            tG4O3zBcO5s.Public_SegmentValue_SelectedIndexChanged -= new System.EventHandler(this.OnSegmentChanged);
+            tG4O3zBcO5s.Public_SegmentValue_SelectedIndexChanged -= new System.EventHandler(this.SegmentComboBox_SelectedValueChanged);
             tG4O3zBcO5s.Public_LineThicknessValue_SelectedIndexChanged -= new System.EventHandler(this.OnLineThicknessChanged);
             tG4O3zBcO5s.Public_LineTypeValue_SelectedIndexChanged -= new System.EventHandler(this.OnLineTypeChanged);
 
@@ -652,7 +652,7 @@ namespace ZentaRio {
             tG4O3zBcO5s.Public_MinimumValue_ValueChanged += new System.EventHandler(this.OnMinimumChanged);
             tG4O3zBcO5s.Public_MaximumValue_ValueChanged += new System.EventHandler(this.OnMaximumChanged);
             tG4O3zBcO5s.Public_FormatValue_TextChanged += new System.EventHandler(this.OnFormatChanged);
-            tG4O3zBcO5s.Public_SegmentValue_SelectedIndexChanged += new System.EventHandler(this.OnSegmentChanged);
+            tG4O3zBcO5s.Public_SegmentValue_SelectedIndexChanged += new System.EventHandler(this.SegmentComboBox_SelectedValueChanged);
             tG4O3zBcO5s.Public_LineThicknessValue_SelectedIndexChanged += new System.EventHandler(this.OnLineThicknessChanged);
             tG4O3zBcO5s.Public_LineTypeValue_SelectedIndexChanged += new System.EventHandler(this.OnLineTypeChanged);
             // The bar is enabled only when at least one row is selected, even after events are

@@ -563,7 +563,7 @@ namespace ZentaRio
             // The grid is refreshed once, after every series has been updated, rather than row by
             // row.
             RefreshSeriesGrid();
-            PositionGridChartSplit(ChannelGridAndChartSplitAutoPosition);
+            FitSplitterToGridColumns(ChannelGridAndChartSplitAutoPosition);
         }
 
         private void OnSeriesTitleMouseMove(object sender, MouseEventArgs e)
@@ -729,7 +729,7 @@ namespace ZentaRio
 
         private void OnSplitterMoved(object sender, EventArgs e)
         {
-            PositionGridChartSplit(ChannelGridAndChartSplitAutoPosition);
+            FitSplitterToGridColumns(ChannelGridAndChartSplitAutoPosition);
         }
 
         public void RegenEvents()
@@ -868,7 +868,7 @@ namespace ZentaRio
         /// <summary></summary>
         private void OnAutoPositionRequested(object sender, EventArgs e)
         {
-            PositionGridChartSplit(true);
+            FitSplitterToGridColumns(true);
         }
 
         /// The function <c>ClearChannelHistoy</c> deletes the channel history file after the user's confirmation.

@@ -301,7 +301,7 @@ namespace ZentaRio
 				EspandiCanali();
 			else
 				CompattaCanali();
-            UpdateCurrentChannelMinSplitSpace(ChannelGridAndChartSplitAutoPosition);
+            FitSplitterToGridColumns(ChannelGridAndChartSplitAutoPosition);
 			if (channelLayoutChanged != null)
 				channelLayoutChanged.Invoke(this, EventArgs.Empty);
 		}
@@ -343,7 +343,7 @@ namespace ZentaRio
             // Applies the layout for the orientation just written to the settings.
             Apply_CurrentFormLayout();
 
-            UpdateCurrentChannelMinSplitSpace(ChannelGridAndChartSplitAutoPosition);
+            FitSplitterToGridColumns(ChannelGridAndChartSplitAutoPosition);
             // Expanded is restored from the settings before the handler is attached. This restore
             // therefore neither enforces the minimum size nor writes the setting back.
             DetailsSplitter.Expanded = ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("CommonPropertiesSplitterIsExpanded", Boolean.FalseString).settingValue == Boolean.TrueString ? true : false;
@@ -367,7 +367,7 @@ namespace ZentaRio
 
         void OnDetailsExpandedChanged(object sender, ExpandedChangeEventArgs e)
         {
-            UpdateCurrentChannelMinSplitSpace(ChannelGridAndChartSplitAutoPosition);
+            FitSplitterToGridColumns(ChannelGridAndChartSplitAutoPosition);
         }
 
         void OnChannelSplitterMoved(object sender, SplitterEventArgs e)

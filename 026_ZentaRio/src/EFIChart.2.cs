@@ -680,7 +680,7 @@ namespace ZentaRio
                 if ((givenX < minXLimit) || (givenX > maxXLimit))
                 {
                     PlayTask = false;
-                    PlayingAnimation();
+                    RaisePlayStopped();
                     return;
                 }
             }

@@ -97,9 +97,9 @@ namespace ZentaRio
             double value5, double value6, bool flag1, bool flag2, double axisMinimum,
             double axisMaximum, double value9, double value10, bool flag3, double value11,
             double value12, double frequency, int lineWidth, int intValue4, bool flag4,
-            bool flag5, bool flag6, Color seriesColor, string text7, double value13,
-            int intValue5, double value14, int intValue6, double value15, int intValue7,
-            double value16, int intValue8, double value17, double value18)
+            bool flag5, bool flag6, Color seriesColor, string text7 = "", double value13 = 0,
+            int intValue5 = 0, double value14 = 0, int intValue6 = 0, double value15 = 0, int intValue7 = 0,
+            double value16 = 0, int intValue8 = 0, double value17 = 0, double value18 = 0)
         {
             // MaxFrequency only ever grows here. Adding a slower series never lowers it.
             if (frequency > TimeAndFrequencyStaticClass.MaxFrequency)

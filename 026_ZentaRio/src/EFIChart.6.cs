@@ -660,7 +660,7 @@ namespace ZentaRio
 
                     this.seriesGrid.CellMouseDown -= OnSeriesGridCellMouseDown;
 
-                    this.seriesGrid.SelectionChanged -= OnSeriesGridSelectionChanged;
+                    this.seriesGrid.SelectionChanged -= SelChAndAxStack_Changed_ForQuickGrid;
 
                     this.seriesGrid.Sorted -= OnGridSortChanged;
 
@@ -670,7 +670,7 @@ namespace ZentaRio
 
                     this.seriesGrid.CellMouseLeave -= OnSeriesGridCellLeave;
 
-                    this.seriesGrid.DataError -= OnSeriesGridDataError;
+                    this.seriesGrid.DataError -= ChannelGrid_DataError;
 
                     this.seriesGrid.VisibleChanged -= OnGridVisibleChanged;
 
@@ -702,7 +702,7 @@ namespace ZentaRio
 
                     this.seriesGrid.CellMouseDown += OnSeriesGridCellMouseDown;
 
-                    this.seriesGrid.SelectionChanged += OnSeriesGridSelectionChanged;
+                    this.seriesGrid.SelectionChanged += SelChAndAxStack_Changed_ForQuickGrid;
 
                     this.seriesGrid.Sorted += OnGridSortChanged;
 
@@ -712,7 +712,7 @@ namespace ZentaRio
 
                     this.seriesGrid.CellMouseLeave += OnSeriesGridCellLeave;
 
-                    this.seriesGrid.DataError += OnSeriesGridDataError;
+                    this.seriesGrid.DataError += ChannelGrid_DataError;
 
                     this.seriesGrid.VisibleChanged += OnGridVisibleChanged;
 

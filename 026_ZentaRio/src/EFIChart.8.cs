@@ -608,7 +608,7 @@ namespace ZentaRio
         public void StartWorker2()
         {
             DoExitWorkerNow = false;
-            workerThread = new System.Threading.Thread(new System.Threading.ThreadStart(my_worker));
+            workerThread = new System.Threading.Thread(new System.Threading.ThreadStart(RunWorkerThread));
             workerThread.Start();
         }
 

@@ -343,11 +343,11 @@ namespace ZentaRio
 		{
 			if (!enabled)
 			{
-				this.mainChart.ViewXY.LineSeriesCursors[1].PositionChanged -= new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.mainChart_LineSeriesCursors_1_PositionChanged);
+				this.mainChart.ViewXY.LineSeriesCursors[1].PositionChanged -= new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnMainPositionChanged);
 			}
 			else if (!this.isNavigationEnabled)
 			{
-				this.mainChart.ViewXY.LineSeriesCursors[1].PositionChanged += new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.mainChart_LineSeriesCursors_1_PositionChanged);
+				this.mainChart.ViewXY.LineSeriesCursors[1].PositionChanged += new Arction.WinForms.Charting.Views.ViewXY.LineSeriesCursor.PositionChangedEventHandler(this.OnMainPositionChanged);
 			}
 			this.isNavigationEnabled = enabled;
 		}
@@ -438,11 +438,11 @@ namespace ZentaRio
 		{
 			if (!enabled)
 			{
-				this.overviewChart.ViewXY.LineSeriesCursors[0].MouseClick -= new MouseEventHandler(this.zoomChart_LineSeriesCursors_0_MouseClick);
+				this.overviewChart.ViewXY.LineSeriesCursors[0].MouseClick -= new MouseEventHandler(this.OnSecondaryMouseDownFirst);
 			}
 			else if (!this.isExportEnabled)
 			{
-				this.overviewChart.ViewXY.LineSeriesCursors[0].MouseClick += new MouseEventHandler(this.zoomChart_LineSeriesCursors_0_MouseClick);
+				this.overviewChart.ViewXY.LineSeriesCursors[0].MouseClick += new MouseEventHandler(this.OnSecondaryMouseDownFirst);
 			}
 			this.isExportEnabled = enabled;
 		}
@@ -512,11 +512,11 @@ namespace ZentaRio
 		{
 			if (!enabled)
 			{
-				this.overviewChart.ViewXY.ChartEventMarkers[this.cursorUpdateCount].MovedByMouse -= new MouseEventHandler(this.StatItemMarker_MovedByMouse);
+				this.overviewChart.ViewXY.ChartEventMarkers[this.cursorUpdateCount].MovedByMouse -= new MouseEventHandler(this.OnOverviewMarkerMouseUp);
 			}
 			else if (!this.isChartRefreshing)
 			{
-				this.overviewChart.ViewXY.ChartEventMarkers[this.cursorUpdateCount].MovedByMouse += new MouseEventHandler(this.StatItemMarker_MovedByMouse);
+				this.overviewChart.ViewXY.ChartEventMarkers[this.cursorUpdateCount].MovedByMouse += new MouseEventHandler(this.OnOverviewMarkerMouseUp);
 			}
 			this.isChartRefreshing = enabled;
 		}
@@ -529,11 +529,11 @@ namespace ZentaRio
 		{
 			if (!enabled)
 			{
-				this.overviewChart.ViewXY.ChartEventMarkers[this.bottomMarkerIndex].MovedByMouse -= new MouseEventHandler(this.StatItemMarker_MovedByMouse);
+				this.overviewChart.ViewXY.ChartEventMarkers[this.bottomMarkerIndex].MovedByMouse -= new MouseEventHandler(this.OnOverviewMarkerMouseUp);
 			}
 			else if (!this.isSplitterMoving)
 			{
-				this.overviewChart.ViewXY.ChartEventMarkers[this.bottomMarkerIndex].MovedByMouse += new MouseEventHandler(this.StatItemMarker_MovedByMouse);
+				this.overviewChart.ViewXY.ChartEventMarkers[this.bottomMarkerIndex].MovedByMouse += new MouseEventHandler(this.OnOverviewMarkerMouseUp);
 			}
 			this.isSplitterMoving = enabled;
 		}

@@ -382,7 +382,7 @@ namespace ZentaRio
 
             // Rows size to their displayed content on scaled screens or when the computed font
             // size falls below 9, so scaled text is not clipped by the default row height.
-            if ((double)ProjectLibrary.screenBasedMultiplier > 1 || CalneZa.FontModule.RecalcCustomFontSize(ProjectLibrary.screenBasedMultiplier) < 9)
+            if ((double)ProjectLibrary.screenBasedMultiplier > 1 || CalneZa.FontModule.RecalcCustomFontSize() < 9)
             {
                 this.seriesGrid.AutoSizeRowsMode = DataGridViewAutoSizeRowsMode.DisplayedCells;
             }
@@ -396,7 +396,7 @@ namespace ZentaRio
             // without it the grid redraws row by row and flickers on scroll and refresh.
             typeof(DataGridView).InvokeMember("DoubleBuffered", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.SetProperty, null, this.seriesGrid, new object[] { true });
 
-            this.seriesGrid.CellPainting += new DataGridViewCellPaintingEventHandler(this.ChannelPropertiesUserCtrlV2_CellPainting);
+            this.seriesGrid.CellPainting += new DataGridViewCellPaintingEventHandler(this.PaintSeriesGridCell);
 
             appVersion.AssegnaDaStringa("1.1.0.0", ".");
 
@@ -455,7 +455,7 @@ namespace ZentaRio
             detailsGroupBox.Font = new Font(detailsGroupBox.Font.FontFamily, detailsGroupBox.Font.Size / fontScale);
             TemplateComboBox.Font = new Font(TemplateComboBox.Font.FontFamily, 10 / fontScale);
             ElneTix.LanguageAndUIStaticClass.MacroCaricaLinguaForm(this, this.Name, false, ProjectLibrary.screenBasedMultiplier);
-            ApplyLanguage();
+            ApplyLocalizedTexts();
 
 
             this.channelProperties.SetTexts();

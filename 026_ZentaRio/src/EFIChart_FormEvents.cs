@@ -81,7 +81,7 @@ namespace ZentaRio
 				}
 			}
 
-			this.L9GOB7NLhar();
+			this.UpdateMaxLabelLengths();
 			// Chart regeneration, segment layout and cursor values are all refreshed inside one
 			// Begin/End update pair, so the chart redraws once.
 			this.RegenChartSeriesAndAxesVisibility_WithChartUpdate();
@@ -302,7 +302,7 @@ namespace ZentaRio
 				this.RegenChartSeriesAndAxesVisibility_WithChartUpdate();
 				this.SetSeriesSegment();
 			}
-			this.L9GOB7NLhar();
+			this.UpdateMaxLabelLengths();
 			this.BeginPrimaryChartUpdate();
 			this.RefreshCursorValues(-1);
 			this.EndPrimaryChartUpdate();
@@ -356,7 +356,7 @@ namespace ZentaRio
 			if (this.isResizing == false)
 			{
 				this.Apply_CurrentFormLayout();
-				this.JVLOBzGH1NM(this.ChannelGridAndChartSplitAutoPosition);
+				this.FitSplitterToGridColumns(this.ChannelGridAndChartSplitAutoPosition);
 				this.ChannelSplitter.SplitterMoved += this.OnChannelSplitterMoved;
 				this.isResizing = true;
 			}

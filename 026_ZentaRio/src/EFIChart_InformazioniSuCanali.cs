@@ -147,7 +147,7 @@ namespace ZentaRio
 		public void SetAutoSplitPosition(bool _AutoSplitPosition)
 		{
 			this.ChannelGridAndChartSplitAutoPosition = _AutoSplitPosition;
-			this.JVLOBzGH1NM(this.ChannelGridAndChartSplitAutoPosition);
+			this.FitSplitterToGridColumns(this.ChannelGridAndChartSplitAutoPosition);
 		}
 
 		private void OnGridCellClick(object param0, DataGridViewCellEventArgs param1)

@@ -26,7 +26,7 @@ public class MyThreadClass
 	/// </summary>
 	public void Run()
 	{
-		chart.WorkerStatus = EFIChart.WORKERSTATUS.RUNNING;
+		chart.WorkerStatus = (int)EFIChart.WORKERSTATUS.RUNNING;
 		bool flag = false;
 		long tickCount = Environment.TickCount;
 		while (true)
@@ -120,6 +120,6 @@ public class MyThreadClass
 			}
 			System.Threading.Thread.Sleep(50);
 		}
-		chart.WorkerStatus = EFIChart.WORKERSTATUS.STILL;
+		chart.WorkerStatus = (int)EFIChart.WORKERSTATUS.STILL;
 	}
 }

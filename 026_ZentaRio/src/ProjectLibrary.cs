@@ -110,7 +110,7 @@ public static class ProjectLibrary
 		return Math.Abs(d1 - d2) < tolerance;
 	}
 
-	public static Color GetColorFromIndex(int index, CommonEnums.SIDE side)
+	public static Color GetColorFromIndex(int index, CommonEnums.SIDE side = CommonEnums.SIDE.LEFT)
 	{
 		// The palette wraps every 16 entries, so index 17 uses colour 1. Right-side series get a
 		// darker shade of the same colour.

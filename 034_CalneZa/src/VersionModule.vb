@@ -16,6 +16,16 @@ Public Module VersionModule
             Me.Build = build
             Me.Revision = revision
         End Sub
+
+        ''' <summary>Reads the parts from text such as "1.1.0.0" split by separator; missing or unreadable parts are 0.</summary>
+        Public Sub AssegnaDaStringa(ByVal testo As String, ByVal separatore As String)
+            Dim parti() As String = testo.Split(New String() {separatore}, StringSplitOptions.None)
+            Dim valori(3) As Integer
+            For i As Integer = 0 To Math.Min(parti.Length, 4) - 1
+                Integer.TryParse(parti(i), valori(i))
+            Next
+            Major = valori(0) : Minor = valori(1) : Build = valori(2) : Revision = valori(3)
+        End Sub
     End Structure
 
     ''' <summary>Orders two versions on all four parts: negative, zero or positive.</summary>

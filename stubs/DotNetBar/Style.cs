@@ -171,7 +171,7 @@ namespace DevComponents.DotNetBar
         public SuperTooltip(IContainer container) : this() { container?.Add(this); }
         public bool Enabled { get { return tip.Active; } set { tip.Active = value; } }
         public SuperTooltipInfo DefaultTooltipSettings { get; set; }
-        public eTooltipColor DefaultFont { get; set; }
+        public Font DefaultFont { get; set; }
         public bool PositionBelowControl { get; set; }
         public string LicenseKey { get; set; }
         public SuperTooltipInfo GetSuperTooltip(object item) { SuperTooltipInfo i; infos.TryGetValue(item, out i); return i; }

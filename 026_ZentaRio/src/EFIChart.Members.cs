@@ -1,0 +1,117 @@
+using System;
+using System.Globalization;
+using System.Windows.Forms;
+using Arction.WinForms.Charting;
+using Arction.WinForms.Charting.Views.ViewXY;
+using ElneTix;
+
+namespace ZentaRio
+{
+    /// <summary>
+    /// The members of EFIChart that its files use and no file holds: other names of its fields,
+    /// the search position in the series grid, and the grid and layout refreshes.
+    /// </summary>
+    public partial class EFIChart
+    {
+        private ChannelPropertiesControl2 tG4O3zBcO5s => channelProperties;
+        private DevComponents.DotNetBar.Controls.DataGridViewX TBfO3f92tGA => seriesGrid;
+        private Form JjcOYXWmDEP => ownerForm;
+        private LightningChartUltimate VkrOYAUDcvY => mainChart;
+        private LightningChartUltimate gTvOYNVc7Og => mainChart;
+        private PartClass YeYOYG6NLgM => mainLogPart;
+        private LineSeriesCursor ThirdCursor => Cursor2;
+        private ToolStripButton MGMO3Loiott => filterButton;
+        /// <summary>The cursor the user works with: 0 the first, 1 the second.</summary>
+        private int DOcOYkkPHIK { get => lastUsedCursorIndex; set => lastUsedCursorIndex = value; }
+        /// <summary>The system font scale the chart fonts are divided by.</summary>
+        private float c4ROJF6vINu => fontScale;
+        private float SuperTooltip_fontScaleMultiplier => fontScale;
+        private float screenBasedMultiplier => fontScale;
+        private int O5EOJKUlyan => defaultPanelWidth;
+        /// <summary>The row whose cell the grid's context menu applies to all selected rows.</summary>
+        private int EitOJuos1d4 { get => auxiliaryIndex; set => auxiliaryIndex = value; }
+        private bool nFPO3EnUcin;
+        /// <summary>Row and column of the last match of the search box in the series grid.</summary>
+        private int CIcOYTyQoTT, XnAOYP3E6DX;
+
+        /// <summary>Shows the series' axis range in its grid row, in the series' format.</summary>
+        private void UpdateRowRangeCells(int rowIndex, string guid)
+        {
+            if (rowIndex < 0) return;
+            seriesGrid.Rows[rowIndex].Cells["MinimumC"].Value = SeriesData.GetMinimum(guid).ToString(SeriesData.GetFormat(guid), CultureInfo.InvariantCulture);
+            seriesGrid.Rows[rowIndex].Cells["MaximumC"].Value = SeriesData.GetMaximum(guid).ToString(SeriesData.GetFormat(guid), CultureInfo.InvariantCulture);
+        }
+
+        private void RealignChartAndGridRow(int rowIndex, string guid)
+        {
+            UpdateRowRangeCells(rowIndex, guid);
+        }
+
+        /// <summary>Brings the cursors into a new X view and reads their values again.</summary>
+        private void SetXViewForCursorGrid(double xmin, double xmax)
+        {
+            foreach (LineSeriesCursor cursor in new[] { primaryCursor, Cursor2 })
+            {
+                if (cursor != null && (cursor.ValueAtXAxis < xmin || cursor.ValueAtXAxis > xmax))
+                    cursor.ValueAtXAxis = xmin + (xmax - xmin) * (cursor == primaryCursor ? 0.25 : 0.75);
+            }
+            RefreshCursorValues(-1);
+        }
+
+        private void RefreshSeriesListVisibility()
+        {
+            ApplySeriesRowVisibility();
+        }
+
+        /// <summary>The GUID that a series, or its title, carries in its Tag; "" for anything else.</summary>
+        private string GetGUIDFromObject(object sender)
+        {
+            return (sender as MouseObject)?.Tag as string ?? "";
+        }
+
+        /// <summary>Shows the chosen layout template as the combo's current entry.</summary>
+        private void UpdateLayout(int index, string layoutPath)
+        {
+            if (index >= 0 && index < TemplateComboBox.Items.Count && TemplateComboBox.SelectedIndex != index)
+                TemplateComboBox.SelectedIndex = index;
+            RemoveTemplateButton.Enabled = TemplateComboBox.SelectedIndex > 0;
+        }
+
+        private void UpdateChartAfterLoad()
+        {
+            UpdateSeriesDataGrid(false);
+            RefreshCursorValues(-1);
+        }
+
+        /// <summary>Puts the cursor readings back while the grid rows are shown or hidden again.</summary>
+        private void ResetSpottingVisibility()
+        {
+            seriesGrid.ClearSelection();
+        }
+
+        private void RefreshSeriesGrid()
+        {
+            seriesGrid.Refresh();
+        }
+
+        private void RefreshLayoutControls()
+        {
+            RemoveTemplateButton.Enabled = TemplateComboBox.SelectedIndex > 0;
+            OnToolStripResized(this, EventArgs.Empty);
+        }
+
+        /// <summary>Shows the second cursor's reading only while two cursors are active.</summary>
+        private void PositionCursorToolStrips()
+        {
+            Cursor2ValueLabel.Visible = ActiveCursorCount == 2;
+            CursorLayoutPanel.PerformLayout();
+        }
+
+        /// <summary>Applies the column choices made in the configuration dialog.</summary>
+        private void ApplyGraphicalModes()
+        {
+            ApplyColumnVisibility();
+            FitSplitterToGridColumns(ChannelGridAndChartSplitAutoPosition);
+        }
+    }
+}
