@@ -10,7 +10,7 @@ namespace ChartingLauncher
 		/// <summary>
 		/// Holds the main window for the whole run.
 		/// </summary>
-		public static WelneRex.frmMDI MainForm;
+		public static WelneRex.FrmMDI MainForm;
 		[STAThread()]
 		static void Main()
 		{
@@ -31,7 +31,7 @@ namespace ChartingLauncher
 			System.Windows.Forms.Application.SetCompatibleTextRenderingDefault(false);
 			n5ZH0chCX6wXDPJIe47v.AppInitializer.yXAhCpFeLZs();
 
-			MainForm = new WelneRex.frmMDI(startupArgument);
+			MainForm = new WelneRex.FrmMDI(startupArgument);
 			System.Windows.Forms.Application.Run(MainForm);
 		}
 		#endregion

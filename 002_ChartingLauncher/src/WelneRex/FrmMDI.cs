@@ -9,6 +9,7 @@ using System.Windows.Forms;
 using Arction.WinForms.Charting;
 using WelneRex.Properties;
 using Microsoft.VisualBasic;
+using EvteLio;
 
 namespace WelneRex
 {
@@ -45,7 +46,7 @@ namespace WelneRex
         private RemotableChartValueGetSetInterface.IRemotableChartValueGetSetInterface remotableChartValues;
         private DorroLio.EvmeLor sharedData;
         private ProjectLibrary projectLibrary;
-        private ZentaRio.ELVENOChart chart;
+        private ZentaRio.EFIChart chart;
         private IContainer components;
         private TableLayoutPanel mainLayoutPanel;
         private ToolStrip mainToolStrip;
@@ -304,7 +305,7 @@ namespace WelneRex
 
         private void CreateChart()
         {
-            chart = new ZentaRio.ELVENOChart(System.Diagnostics.Process.GetCurrentProcess().Id, ZentaRio.ELVENOChart.ChartMode.Main, this, remotableChartValues, sharedData, progressBar);
+            chart = new ZentaRio.EFIChart(System.Diagnostics.Process.GetCurrentProcess().Id, ZentaRio.EFIChart.ChartMode.FILEMODE, this, remotableChartValues, sharedData, progressBar);
             chart.Resize += Chart_Resize;
             chart.CompactExpandChannelsEvent += Chart_CompactExpandChannels;
             chart.CompactExpandDetailsEvent += Chart_CompactExpandDetails;
@@ -457,8 +458,8 @@ namespace WelneRex
                 int sessionIndex = 0;
                 int partIndex = 0;
                 if (ElneTix.SessionAndPartStaticClass.SelectSessionAndPart(this, interactive, Sessioni_Apertura,
-                                                                                      out sessionIndex,
-                                                                                      out partIndex))
+                                                                                      ref sessionIndex,
+                                                                                      ref partIndex))
                 {
                     // Vuol dire che l'utente ha fatto una scelta
                     ElneTix.SessionAndPartStaticClass.Sessioni_Apertura_Main = Sessioni_Apertura;
@@ -1729,8 +1730,8 @@ namespace WelneRex
                 int partIndex = 0;
 
                 if (ElneTix.SessionAndPartStaticClass.SelectSessionAndPart(this, interactive, Sessioni_Apertura,
-                                                                                      out sessionIndex,
-                                                                                      out partIndex))
+                                                                                      ref sessionIndex,
+                                                                                      ref partIndex))
                 {
                     // Vuol dire che l'utente ha fatto una scelta
                     ElneTix.SessionAndPartStaticClass.Sessioni_Apertura_Compare = Sessioni_Apertura;

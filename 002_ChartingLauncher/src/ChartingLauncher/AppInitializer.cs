@@ -1,0 +1,11 @@
+namespace n5ZH0chCX6wXDPJIe47v
+{
+    internal static class AppInitializer
+    {
+        /// <summary>Notes when this run began, before the first window.</summary>
+        internal static void yXAhCpFeLZs()
+        {
+            WelneRex.AppGlobals.ProcessStartTime = System.Diagnostics.Process.GetCurrentProcess().StartTime;
+        }
+    }
+}
