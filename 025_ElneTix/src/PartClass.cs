@@ -1575,9 +1575,9 @@ namespace ElneTix
         }
         public PartClass(CommonEnums.dataFileTypeEnum fileType) : this()
         {
-            dataFileType = fileType;
+            DataFileType = fileType;
         }
-        public CommonEnums.dataFileTypeEnum dataFileType;
+        public CommonEnums.dataFileTypeEnum DataFileType;
         public int UTCTimeOffsetInMinutes;
         //Reimposta i valori correnti
         public void InitPart()
@@ -1788,7 +1788,7 @@ namespace ElneTix
             Channels.Columns.Add(c);
         }
 
-        public bool LoadFromMDF(Form ownerform, string name)
+        public bool LoadFromMDF(Form ownerform, bool interactionflag, string name)
         {
 
             //Utilizza l'EXE del mdf manager per effettuare il caricamento
@@ -1813,7 +1813,7 @@ namespace ElneTix
                 ref gs, ref des);
             sw.Stop();
 
-            if (!caricato)
+            if (!caricato && interactionflag)
             {
                 string[] dd = new string[] { des, gs.ToString() };
                 LanguageAndUIStaticClass.Filtered_Gestione_MsgBox(ownerform, MsgBoxStyle.OkOnly, 66, dd);
@@ -1921,7 +1921,7 @@ namespace ElneTix
                 selector.My_List = new DataTable();
                 selector.My_Rowfilter = "";
 
-                selector.My_List.Columns.Add(LanguageAndUIStaticClass.MacroAggiungiCampo("TimeColumnName", 10));
+                selector.My_List.Columns.Add(DatasetStaticClass.MacroAggiungiCampo("TimeColumnName", 10));
 
                 selector.Text = LanguageAndUIStaticClass.VoceDiDatabaseMenu("Interface", "TimeColumnSelector_Title");
 
