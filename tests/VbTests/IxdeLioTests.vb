@@ -73,6 +73,12 @@ Public Class IxdeLioTests
         ' An existing device is not made again: one failure.
         Assert.Equal(1, data.Run("/CREATE ENGINE 5"))
         Assert.Equal(0, data.Run("/VALIDATE DEVICE/ENGINE.DEV/ENGINE.XML"))
+        ' A descriptor's variables go into the device's tables.
+        File.WriteAllText(Path.Combine(data.DataDir, "DESC.XML"), "<DESCRIPTOR><CalibrationValues><FactoryName>K1</FactoryName><Address>0x2000</Address><NByte>2</NByte></CalibrationValues></DESCRIPTOR>")
+        Assert.Equal(0, data.Run("/ADDDESCRIPTOR DEVICE/ENGINE.DEV/ENGINE.XML DESC.XML DESC"))
+        device = New DataSet
+        device.ReadXml(data.DeviceFile("ENGINE"))
+        Assert.Equal(2, device.Tables("CalibrationValues").Select("FactoryName = 'K1'")(0)("NByte"))
         Assert.Equal(0, data.Run("/ASAP2EXPORT_DEVICEFILENAME ENGINE /ASAP2EXPORT_INIFILE Templates/a2lgen.ini /ASAP2EXPORT_OUTPUTFILE ENGINE.a2l"))
         Assert.Contains("/begin PROJECT ENGINE", File.ReadAllText(Path.Combine(data.DataDir, "ENGINE.a2l")))
         ' A device the list doesn't hold gives the export's code.

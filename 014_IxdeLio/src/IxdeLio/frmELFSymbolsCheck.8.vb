@@ -203,7 +203,7 @@ ActualDeviceEdited, ActualPURText,
                         ' A channel whose total Size differs from a 1-byte element size is a char
                         ' array and becomes a string channel, e.g. Size 16 with NByteSingleValue
                         ' 1. Size 1 with NByteSingleValue 1 falls through to the ELF type.
-                        objectType = DirectType(PURTypes.Channel_String_variable, Integer)
+                        objectType = DirectCast(PURTypes.Channel_String_variable, Integer)
                     Else
 
                         ' Only Float gets its own type. Char/unknown, integer and any other code
@@ -211,13 +211,13 @@ ActualDeviceEdited, ActualPURText,
                         Select Case CByte(lista.My_Record(i)("ELFVarType"))
 
                             Case ElfVarTypeCodes.Character_Unknown, ElfVarTypeCodes.Integer_Unsigned_or_Signed
-                                objectType = DirectType(PURTypes.unknownContinuousPUR, Integer)
+                                objectType = DirectCast(PURTypes.unknownContinuousPUR, Integer)
 
                             Case ElfVarTypeCodes.Float
-                                objectType = DirectType(PURTypes.FloatBigEndian_integerSingleValue, Integer)
+                                objectType = DirectCast(PURTypes.FloatBigEndian_integerSingleValue, Integer)
 
                             Case Else
-                                objectType = DirectType(PURTypes.unknownContinuousPUR, Integer)
+                                objectType = DirectCast(PURTypes.unknownContinuousPUR, Integer)
                         End Select
 
                     End If
@@ -226,27 +226,27 @@ ActualDeviceEdited, ActualPURText,
 
                     Select Case TableInTraduzione.TableName
                         Case "CalibrationValues"
-                            objectType = DirectType(PURTypes.unknown_STATIC_STRUCTURE_PUR, Integer)
+                            objectType = DirectCast(PURTypes.unknown_STATIC_STRUCTURE_PUR, Integer)
 
                         Case "CalibrationSharedAxes"
                             ' Exactly 2 selects the char variant. Any other size, 0 included,
                             ' selects the Int variant. The same rule applies to curves and maps.
                             If StructureTypeSize = 2 Then
-                                objectType = DirectType(PURTypes.SharedAxisTypeChar, Integer)
+                                objectType = DirectCast(PURTypes.SharedAxisTypeChar, Integer)
                             Else
-                                objectType = DirectType(PURTypes.SharedAxisTypeInt, Integer)
+                                objectType = DirectCast(PURTypes.SharedAxisTypeInt, Integer)
                             End If
                         Case "CalibrationCurves"
                             If StructureTypeSize = 2 Then
-                                objectType = DirectType(PURTypes.EctSingleByte2DTableCurve, Integer)
+                                objectType = DirectCast(PURTypes.EctSingleByte2DTableCurve, Integer)
                             Else
-                                objectType = DirectType(PURTypes.EctSingleByte2DTableCurveInt, Integer)
+                                objectType = DirectCast(PURTypes.EctSingleByte2DTableCurveInt, Integer)
                             End If
                         Case "CalibrationMaps"
                             If StructureTypeSize = 2 Then
-                                objectType = DirectType(PURTypes.EctSingleByte3DTableMap, Integer)
+                                objectType = DirectCast(PURTypes.EctSingleByte3DTableMap, Integer)
                             Else
-                                objectType = DirectType(PURTypes.EctSingleByte3DTableMapInt, Integer)
+                                objectType = DirectCast(PURTypes.EctSingleByte3DTableMapInt, Integer)
                             End If
                         Case "CalibrationCuboids"
                             ' Cuboids and any unlisted table keep the form's current myObjectType.

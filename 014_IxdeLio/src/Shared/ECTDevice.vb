@@ -86,21 +86,30 @@ Namespace DorroLio
         Public Function ImportaDescrittore(ByVal device As ECTDevice, ByVal elf As IxdeLio.ElfClass, ByVal descriptorFile As String, ByVal showMessages As Boolean) As Boolean
             Dim descriptor As New DataSet
             Try
-                descriptor.ReadXml(descriptorFile, XmlReadMode.ReadSchema)
+                descriptor.ReadXml(descriptorFile)
             Catch ex As Exception
                 CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                 Return False
             End Try
             For Each table As DataTable In descriptor.Tables
-                If device.DeviceDataSet.Tables.Contains(table.TableName) AndAlso table.Columns.Contains("FactoryName") Then
-                    Dim target As DataTable = device.DeviceDataSet.Tables(table.TableName)
-                    For Each row As DataRow In table.Rows
+                If Not device.DeviceDataSet.Tables.Contains(table.TableName) Then
+                    device.DeviceDataSet.Merge(table, False, MissingSchemaAction.Add)
+                    Continue For
+                End If
+                ' The values go into the device's columns of the same names, as the device types them.
+                Dim target As DataTable = device.DeviceDataSet.Tables(table.TableName)
+                For Each row As DataRow In table.Rows
+                    If table.Columns.Contains("FactoryName") AndAlso target.Columns.Contains("FactoryName") Then
                         For Each old As DataRow In target.Select("FactoryName='" & CalneZa.StringModule.StringaNonNull(row, "FactoryName").Replace("'", "''") & "'")
                             target.Rows.Remove(old)
                         Next
+                    End If
+                    Dim added As DataRow = target.NewRow()
+                    For Each column As DataColumn In table.Columns
+                        If target.Columns.Contains(column.ColumnName) AndAlso Not IsDBNull(row(column)) Then added(column.ColumnName) = row(column)
                     Next
-                End If
-                device.DeviceDataSet.Merge(table, False, MissingSchemaAction.Add)
+                    target.Rows.Add(added)
+                Next
             Next
             descriptor.Dispose()
             Return True
