@@ -131,4 +131,47 @@ Public Class IxdeLioTests
         Assert.False(CBool(device.Tables("ValidationResult").Rows(0)("OverallValidationResult")))
     End Sub
 
+    <Fact>
+    Public Sub TheDeviceListDuplicatesAndDeletesADevice()
+        Assert.Equal(0, data.Run("/CREATE VALVE 8"))
+        ' The device list as the start makes it, with its server object in this process.
+        Dim vars As IxdeLioSharedVariablesClass = IxdeLio.Generico.SharedVars
+        vars.ApplicationMenu = New DataSet
+        vars.CommonMenu = New DataSet
+        EvneZa.CaricaFileMenu("IxdeLio", vars.ApplicationMenu)
+        EvneZa.CaricaFileMenu("MelsaVik", vars.CommonMenu)
+        vars.MyRemotableDatabaseManagementInterfaceObj = New RemoteDeviceManagementTypeLib.RemoteDeviceManagementTypeLibClass()
+        vars.ECTDevicesXMLClassObj = New EvmeLor
+        Dim project As Type = GetType(IxdeLio.FrmDeviceList).Assembly.GetType("My.MyProject")
+        Dim forms As Object = project.GetProperty("Forms", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public).GetValue(Nothing)
+        Dim list As IxdeLio.FrmDeviceList = CType(forms.GetType().GetProperty("FrmDeviceList").GetValue(forms), IxdeLio.FrmDeviceList)
+        list.Show()
+        DeviceManagement.DeviceFileOperations.RefreshDeviceList(True, True, True)
+        Application.DoEvents()
+        Dim SelectDevice = Sub(name As String)
+                               For Each row As DevComponents.DotNetBar.SuperGrid.GridRow In list.ListaDeviceSuperGrid.PrimaryGrid.Rows.Cast(Of Object).ToList()
+                                   If CStr(row.Cells("ValueColumn").Value) = name Then row.SetActive()
+                               Next
+                               Application.DoEvents()
+                           End Sub
+        SelectDevice("VALVE")
+        MainMenuStart.AnswerNextDialog("VALVE2")
+        list.DuplicaDevice()
+        Assert.True(File.Exists(data.DeviceFile("VALVE2")))
+        ' Delete asks twice (the device, then its folder): both are answered Yes.
+        SelectDevice("VALVE2")
+        Dim answers As New Timer With {.Interval = 100}
+        AddHandler answers.Tick, Sub()
+                                     For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                         If f.Modal Then f.DialogResult = DialogResult.Yes
+                                     Next
+                                 End Sub
+        answers.Start()
+        list.DeleteDatabase()
+        answers.Stop()
+        Assert.False(Directory.Exists(Path.GetDirectoryName(data.DeviceFile("VALVE2"))))
+        Assert.True(File.Exists(data.DeviceFile("VALVE")))
+        list.Hide()
+    End Sub
+
 End Class

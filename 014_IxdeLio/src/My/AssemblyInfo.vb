@@ -4,3 +4,4 @@ Imports System.Reflection
 <Assembly: AssemblyProduct("IxdeLio")>
 <Assembly: AssemblyDescription("Device manager")>
 <Assembly: AssemblyVersion("1.0.0.0")>
+<Assembly: Runtime.CompilerServices.InternalsVisibleTo("VbTests")>
