@@ -4,7 +4,7 @@ Partial Public Module MessageModule
     ''' The calibration editor's message boxes: message ID of the MsgBox table of the menu database,
     ''' in the language given, with Arg put into its placeholders.
     ''' </summary>
-    Public NotInheritable Class MessageBoxHelper
+    Partial Public NotInheritable Class MessageBoxHelper
 
         ''' <summary>
         ''' Shows message ID through Gestione_MsgBox; MenuDb holds both the MsgBox and the

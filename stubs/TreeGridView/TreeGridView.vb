@@ -7,7 +7,8 @@ Public Class TreeGridView
     Private ReadOnly _nodes As TreeGridNodeCollection
     Public Property ImageList As ImageList
     Public Event NodeExpanded As EventHandler
-    Public Event NodeCollapsed As EventHandler
+    Public Event NodeCollapsed(sender As Object, e As CollapsedEventArgs)
+    Public Event NodeCollapsing(sender As Object, e As CollapsingEventArgs)
 
     Public Sub New()
         _nodes = New TreeGridNodeCollection(Nothing, Me)
@@ -56,8 +57,15 @@ Public Class TreeGridView
     End Sub
 
     Friend Sub RaiseExpanded(node As TreeGridNode, expanded As Boolean)
-        If expanded Then RaiseEvent NodeExpanded(node, EventArgs.Empty) Else RaiseEvent NodeCollapsed(node, EventArgs.Empty)
+        If expanded Then RaiseEvent NodeExpanded(node, EventArgs.Empty) Else RaiseEvent NodeCollapsed(Me, New CollapsedEventArgs(node))
     End Sub
+
+    ' Asks the handlers before a node collapses; True when none cancelled it.
+    Friend Function RaiseCollapsing(node As TreeGridNode) As Boolean
+        Dim e As New CollapsingEventArgs(node)
+        RaiseEvent NodeCollapsing(Me, e)
+        Return Not e.Cancel
+    End Function
 End Class
 
 Public Class TreeGridNode
@@ -111,6 +119,7 @@ Public Class TreeGridNode
     End Function
 
     Private Sub SetExpanded(value As Boolean)
+        If Not value AndAlso IsExpanded AndAlso Grid IsNot Nothing AndAlso Not Grid.RaiseCollapsing(Me) Then Return
         IsExpanded = value
         If Grid Is Nothing Then Return
         For Each child As TreeGridNode In Nodes
@@ -177,4 +186,22 @@ End Class
 
 Public Class TreeGridColumn
     Inherits DataGridViewTextBoxColumn
+End Class
+
+Public Class CollapsingEventArgs
+    Inherits System.ComponentModel.CancelEventArgs
+    Public ReadOnly Property Node As TreeGridNode
+
+    Public Sub New(node As TreeGridNode)
+        Me.Node = node
+    End Sub
+End Class
+
+Public Class CollapsedEventArgs
+    Inherits EventArgs
+    Public ReadOnly Property Node As TreeGridNode
+
+    Public Sub New(node As TreeGridNode)
+        Me.Node = node
+    End Sub
 End Class

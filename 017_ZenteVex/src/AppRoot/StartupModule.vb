@@ -111,73 +111,73 @@ Namespace AppRoot
 			' default is written back. Val turns non-numeric text into 0, and any value other than
 			' 0 or 1 is used as 0. In this group an out-of-range value is replaced only in memory,
 			' and the stored text is left as it is.
-			If SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "Learn", "Enabled", False) <> "" Then
-				LearnEnabled = CShort(Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "Learn", "Enabled", False)))
+			If SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "Learn", "Enabled", False) <> "" Then
+				LearnEnabled = CShort(Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "Learn", "Enabled", False)))
 				If LearnEnabled <> 0 And LearnEnabled <> 1 Then
 					LearnEnabled = 0
 				End If
 			Else
 				LearnEnabled = 0
-				SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "Learn", "Enabled", LearnEnabled, False, False)
+				SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "Learn", "Enabled", LearnEnabled, False, False)
 			End If
 
-			If SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "SetupMap", "Enabled", False) <> "" Then
-				SetupMapEnabled = CShort(Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "SetupMap", "Enabled", False)))
+			If SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "SetupMap", "Enabled", False) <> "" Then
+				SetupMapEnabled = CShort(Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "SetupMap", "Enabled", False)))
 				If SetupMapEnabled <> 0 And SetupMapEnabled <> 1 Then
 					SetupMapEnabled = 0
 				End If
 			Else
 				SetupMapEnabled = 0
-				SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "SetupMap", "Enabled", SetupMapEnabled, False, False)
+				SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "SetupMap", "Enabled", SetupMapEnabled, False, False)
 			End If
 
-			If SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "CustomTools", "Enabled", False) <> "" Then
-				CustomToolsEnabled = CShort(Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "CustomTools", "Enabled", False)))
+			If SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "CustomTools", "Enabled", False) <> "" Then
+				CustomToolsEnabled = CShort(Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "CustomTools", "Enabled", False)))
 				If CustomToolsEnabled <> 0 And CustomToolsEnabled <> 1 Then
 					CustomToolsEnabled = 0
 				End If
 			Else
 				CustomToolsEnabled = 0
-				SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "CustomTools", "Enabled", CustomToolsEnabled, False, False)
+				SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "CustomTools", "Enabled", CustomToolsEnabled, False, False)
 			End If
 
-			If SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "CalculateMD5", "Enabled", False) <> "" Then
-				CalculateMd5Enabled = CShort(Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "CalculateMD5", "Enabled", False)))
+			If SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "CalculateMD5", "Enabled", False) <> "" Then
+				CalculateMd5Enabled = CShort(Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "CalculateMD5", "Enabled", False)))
 				If CalculateMd5Enabled <> 0 And CalculateMd5Enabled <> 1 Then
 					CalculateMd5Enabled = 0
 				End If
 			Else
 				CalculateMd5Enabled = 0
-				SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "CalculateMD5", "Enabled", CalculateMd5Enabled, False, False)
+				SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "CalculateMD5", "Enabled", CalculateMd5Enabled, False, False)
 			End If
 
-			If SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "MD5CheckCommand", "Enabled", False) <> "" Then
-				Md5CheckCommandEnabled = CShort(Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "MD5CheckCommand", "Enabled", False)))
+			If SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "MD5CheckCommand", "Enabled", False) <> "" Then
+				Md5CheckCommandEnabled = CShort(Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "MD5CheckCommand", "Enabled", False)))
 				If Md5CheckCommandEnabled <> 0 And Md5CheckCommandEnabled <> 1 Then
 					Md5CheckCommandEnabled = 0
 				End If
 			Else
 				Md5CheckCommandEnabled = 0
-				SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "MD5CheckCommand", "Enabled", Md5CheckCommandEnabled, False, False)
+				SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "MD5CheckCommand", "Enabled", Md5CheckCommandEnabled, False, False)
 			End If
 
-			If SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "HDP_CRP", "Enabled", False) <> "" Then
+			If SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "HDP_CRP", "Enabled", False) <> "" Then
 				' Val returns a Double that is rounded into the Short, so "0.5" becomes 0 and is
 				' kept, while "1.5" becomes 2 and is reset to 0. A number beyond the Short range
 				' throws here.
-				HdpCrpEnabled = Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "HDP_CRP", "Enabled", False))
+				HdpCrpEnabled = Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "HDP_CRP", "Enabled", False))
 				If HdpCrpEnabled <> 0 And HdpCrpEnabled <> 1 Then
 					HdpCrpEnabled = 0
 				End If
 			Else
 				HdpCrpEnabled = 0
-				If SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "HDR_CRP", "Enabled", False) <> "" Then
+				If SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "HDR_CRP", "Enabled", False) <> "" Then
 					Dim TempValue As String
 					' The old HDR_CRP value must be read before it is deleted below. It is moved
 					' to HDP_CRP only when HDP_CRP is missing.
-					TempValue = SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "HDR_CRP", "Enabled", False)
-					SharedData.Cancella_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "HDR_CRP", "Enabled", False)
-					SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "HDP_CRP", "Enabled", TempValue, False, False)
+					TempValue = SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "HDR_CRP", "Enabled", False)
+					SharedData.Cancella_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "HDR_CRP", "Enabled", False)
+					SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "HDP_CRP", "Enabled", TempValue, False, False)
 					If IsNumeric(TempValue) Then
 						Dim Enabled_Value As Double
 						Enabled_Value = Val(TempValue)
@@ -188,157 +188,157 @@ Namespace AppRoot
 				End If
 				' This overwrites the raw value copied from HDR_CRP just above with the checked
 				' one, so an old value such as "5" ends up stored as 0 under HDP_CRP.
-				SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "HDP_CRP", "Enabled", HdpCrpEnabled, False, False)
+				SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "HDP_CRP", "Enabled", HdpCrpEnabled, False, False)
 			End If
 
-			If SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "HDP_CRP_ShowDeviceName", "Enabled", False) <> "" Then
-				HdpCrpShowDeviceNameEnabled = Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "HDP_CRP_ShowDeviceName", "Enabled", False))
+			If SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "HDP_CRP_ShowDeviceName", "Enabled", False) <> "" Then
+				HdpCrpShowDeviceNameEnabled = Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "HDP_CRP_ShowDeviceName", "Enabled", False))
 				If HdpCrpShowDeviceNameEnabled <> 0 And HdpCrpShowDeviceNameEnabled <> 1 Then
 					HdpCrpShowDeviceNameEnabled = 0
 				End If
 			Else
 				HdpCrpShowDeviceNameEnabled = 0
-				SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "HDP_CRP_ShowDeviceName", "Enabled", HdpCrpShowDeviceNameEnabled, False, False)
+				SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "HDP_CRP_ShowDeviceName", "Enabled", HdpCrpShowDeviceNameEnabled, False, False)
 			End If
 
-			If SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "HDP_CRP_IncludeDeviceNameInCRP", "Enabled", False) <> "" Then
-				HdpCrpIncludeDeviceNameEnabled = Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "HDP_CRP_IncludeDeviceNameInCRP", "Enabled", False))
+			If SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "HDP_CRP_IncludeDeviceNameInCRP", "Enabled", False) <> "" Then
+				HdpCrpIncludeDeviceNameEnabled = Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "HDP_CRP_IncludeDeviceNameInCRP", "Enabled", False))
 				If HdpCrpIncludeDeviceNameEnabled <> 0 And HdpCrpIncludeDeviceNameEnabled <> 1 Then
 					HdpCrpIncludeDeviceNameEnabled = 0
 				End If
 			Else
 				HdpCrpIncludeDeviceNameEnabled = 0
-				SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "HDP_CRP_IncludeDeviceNameInCRP", "Enabled", HdpCrpIncludeDeviceNameEnabled, False, False)
+				SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "HDP_CRP_IncludeDeviceNameInCRP", "Enabled", HdpCrpIncludeDeviceNameEnabled, False, False)
 			End If
 
-			If SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "NKFT", "Enabled", False) <> "" Then
-				NkftEnabled = Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "NKFT", "Enabled", False))
+			If SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "NKFT", "Enabled", False) <> "" Then
+				NkftEnabled = Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "NKFT", "Enabled", False))
 				If NkftEnabled <> 0 And NkftEnabled <> 1 Then
 					NkftEnabled = 0
 				End If
 			Else
 				NkftEnabled = 0
-				SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "NKFT", "Enabled", NkftEnabled, False, False)
+				SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "NKFT", "Enabled", NkftEnabled, False, False)
 			End If
 
-			If SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "CRPOutput", "Enabled", False) <> "" Then
-				CrpOutputEnabled = Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "CRPOutput", "Enabled", False))
+			If SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "CRPOutput", "Enabled", False) <> "" Then
+				CrpOutputEnabled = Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "CRPOutput", "Enabled", False))
 				If CrpOutputEnabled <> 0 And CrpOutputEnabled <> 1 Then
 					CrpOutputEnabled = 0
 				End If
 			Else
 				CrpOutputEnabled = 0
-				SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "CRPOutput", "Enabled", CrpOutputEnabled, False, False)
+				SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "CRPOutput", "Enabled", CrpOutputEnabled, False, False)
 			End If
 
-			If SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "MemoryAreasReading", "Enabled", False) <> "" Then
-				MemoryAreasReadingEnabled = CShort(Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "MemoryAreasReading", "Enabled", False)))
+			If SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "MemoryAreasReading", "Enabled", False) <> "" Then
+				MemoryAreasReadingEnabled = CShort(Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "MemoryAreasReading", "Enabled", False)))
 				If MemoryAreasReadingEnabled <> 0 And MemoryAreasReadingEnabled <> 1 Then
 					MemoryAreasReadingEnabled = 0
 				End If
 			Else
 				MemoryAreasReadingEnabled = 0
-				SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "MemoryAreasReading", "Enabled", MemoryAreasReadingEnabled, False, False)
+				SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "MemoryAreasReading", "Enabled", MemoryAreasReadingEnabled, False, False)
 			End If
 
 
 			' Control_Flag is never assigned, so it passes False like the other reads. From here
 			' on an out-of-range stored value is also rewritten as 0.
-			If SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "ResetDiag", "Enabled", Control_Flag) <> "" Then
-				ResetDiagEnabled = Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "ResetDiag", "Enabled", False))
+			If SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "ResetDiag", "Enabled", Control_Flag) <> "" Then
+				ResetDiagEnabled = Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "ResetDiag", "Enabled", False))
 				If ResetDiagEnabled <> 0 And ResetDiagEnabled <> 1 Then
 					ResetDiagEnabled = 0
-					SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "Resetdiag", "Enabled", ResetDiagEnabled, False, False)
+					SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "Resetdiag", "Enabled", ResetDiagEnabled, False, False)
 				End If
 			Else
 				ResetDiagEnabled = 0
-				SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "Resetdiag", "Enabled", ResetDiagEnabled, False, False)
+				SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "Resetdiag", "Enabled", ResetDiagEnabled, False, False)
 			End If
 
-			If SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "OutputDiagnosis", "Enabled", Control_Flag) <> "" Then
-				OutputDiagnosisEnabled = Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "OutputDiagnosis", "Enabled", False))
+			If SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "OutputDiagnosis", "Enabled", Control_Flag) <> "" Then
+				OutputDiagnosisEnabled = Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "OutputDiagnosis", "Enabled", False))
 				If OutputDiagnosisEnabled <> 0 And OutputDiagnosisEnabled <> 1 Then
 					OutputDiagnosisEnabled = 0
-					SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "OutputDiagnosis", "Enabled", OutputDiagnosisEnabled, False, False)
+					SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "OutputDiagnosis", "Enabled", OutputDiagnosisEnabled, False, False)
 				End If
 			Else
 				OutputDiagnosisEnabled = 0
-				SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "OutputDiagnosis", "Enabled", OutputDiagnosisEnabled, False, False)
+				SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "OutputDiagnosis", "Enabled", OutputDiagnosisEnabled, False, False)
 			End If
 
-			If SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "CounterReset", "Enabled", Control_Flag) <> "" Then
-				CounterResetEnabled = Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "CounterReset", "Enabled", False))
+			If SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "CounterReset", "Enabled", Control_Flag) <> "" Then
+				CounterResetEnabled = Val(SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "CounterReset", "Enabled", False))
 				If CounterResetEnabled <> 0 And CounterResetEnabled <> 1 Then
 					CounterResetEnabled = 0
-					SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "CounterReset", "Enabled", CounterResetEnabled, False, False)
+					SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "CounterReset", "Enabled", CounterResetEnabled, False, False)
 				End If
 			Else
 				CounterResetEnabled = 0
-				SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "CounterReset", "Enabled", CounterResetEnabled, False, False)
+				SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "CounterReset", "Enabled", CounterResetEnabled, False, False)
 			End If
 
-			If SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "NameAndDateChange", "Enabled", False) <> "" Then
+			If SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "NameAndDateChange", "Enabled", False) <> "" Then
 				' CType on the raw text, unlike Val, throws InvalidCastException on non-numeric
 				' text such as "yes". This switch and the ones using CType below need numeric text
 				' in the file.
-				NameAndDateChangeEnabled = CType(SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "NameAndDateChange", "Enabled", False), Short)
+				NameAndDateChangeEnabled = CType(SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "NameAndDateChange", "Enabled", False), Short)
 				If NameAndDateChangeEnabled <> 0 And NameAndDateChangeEnabled <> 1 Then
 					NameAndDateChangeEnabled = 0
-					SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "NameAndDateChange", "Enabled", NameAndDateChangeEnabled, False, False)
+					SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "NameAndDateChange", "Enabled", NameAndDateChangeEnabled, False, False)
 				End If
 			Else
 				' Unlike most switches, a missing NameAndDateChange entry defaults to 1 and is
 				' written back as 1.
 				NameAndDateChangeEnabled = 1
-				SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "NameAndDateChange", "Enabled", NameAndDateChangeEnabled, False, False)
+				SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "NameAndDateChange", "Enabled", NameAndDateChangeEnabled, False, False)
 			End If
 
-			If SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "ConsistencyCheckDeviceFirmware", "Enabled", False) <> "" Then
-				ConsistencyCheckEnabled = CType(SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "ConsistencyCheckDeviceFirmware", "Enabled", False), Short)
+			If SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "ConsistencyCheckDeviceFirmware", "Enabled", False) <> "" Then
+				ConsistencyCheckEnabled = CType(SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "ConsistencyCheckDeviceFirmware", "Enabled", False), Short)
 				If ConsistencyCheckEnabled <> 0 And ConsistencyCheckEnabled <> 1 Then
 					ConsistencyCheckEnabled = 0
-					SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "ConsistencyCheckDeviceFirmware", "Enabled", ConsistencyCheckEnabled, False, False)
+					SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "ConsistencyCheckDeviceFirmware", "Enabled", ConsistencyCheckEnabled, False, False)
 				End If
 			Else
 				ConsistencyCheckEnabled = 0
-				SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "ConsistencyCheckDeviceFirmware", "Enabled", ConsistencyCheckEnabled, False, False)
+				SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "ConsistencyCheckDeviceFirmware", "Enabled", ConsistencyCheckEnabled, False, False)
 			End If
 
-			If SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "RemovableDrivesDetection", "Enabled", False) <> "" Then
-				RemovableDrivesDetectionEnabled = CType(SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "RemovableDrivesDetection", "Enabled", False), Short)
+			If SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "RemovableDrivesDetection", "Enabled", False) <> "" Then
+				RemovableDrivesDetectionEnabled = CType(SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "RemovableDrivesDetection", "Enabled", False), Short)
 				If RemovableDrivesDetectionEnabled <> 0 And RemovableDrivesDetectionEnabled <> 1 Then
 					RemovableDrivesDetectionEnabled = 0
-					SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "RemovableDrivesDetection", "Enabled", RemovableDrivesDetectionEnabled, False, False)
+					SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "RemovableDrivesDetection", "Enabled", RemovableDrivesDetectionEnabled, False, False)
 				End If
 			Else
 				RemovableDrivesDetectionEnabled = 0
-				SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "RemovableDrivesDetection", "Enabled", RemovableDrivesDetectionEnabled, False, False)
+				SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "RemovableDrivesDetection", "Enabled", RemovableDrivesDetectionEnabled, False, False)
 			End If
 
 
-			If SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "NetworkDrivesDetection", "Enabled", False) <> "" Then
-				NetworkDrivesDetectionEnabled = CType(SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "NetworkDrivesDetection", "Enabled", False), Short)
+			If SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "NetworkDrivesDetection", "Enabled", False) <> "" Then
+				NetworkDrivesDetectionEnabled = CType(SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "NetworkDrivesDetection", "Enabled", False), Short)
 				If NetworkDrivesDetectionEnabled <> 0 And NetworkDrivesDetectionEnabled <> 1 Then
 					NetworkDrivesDetectionEnabled = 0
-					SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "NetworkDrivesDetection", "Enabled", NetworkDrivesDetectionEnabled, False, False)
+					SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "NetworkDrivesDetection", "Enabled", NetworkDrivesDetectionEnabled, False, False)
 				End If
 			Else
 				NetworkDrivesDetectionEnabled = 0
-				SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "NetworkDrivesDetection", "Enabled", NetworkDrivesDetectionEnabled, False, False)
+				SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "NetworkDrivesDetection", "Enabled", NetworkDrivesDetectionEnabled, False, False)
 			End If
 
 			ResetFlag = 0
 
-			If SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "NameAndDateChangeConfirmationRequest", "Enabled", False) <> "" Then
-				NameAndDateConfirmationEnabled = CType(SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "NameAndDateChangeConfirmationRequest", "Enabled", False), Short)
+			If SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "NameAndDateChangeConfirmationRequest", "Enabled", False) <> "" Then
+				NameAndDateConfirmationEnabled = CType(SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "NameAndDateChangeConfirmationRequest", "Enabled", False), Short)
 				If NameAndDateConfirmationEnabled <> 0 And NameAndDateConfirmationEnabled <> 1 Then
 					NameAndDateConfirmationEnabled = 0
-					SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "NameAndDateChangeConfirmationRequest", "Enabled", NameAndDateConfirmationEnabled, False, False)
+					SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "NameAndDateChangeConfirmationRequest", "Enabled", NameAndDateConfirmationEnabled, False, False)
 				End If
 			Else
 				' A missing confirmation entry defaults to 1, like NameAndDateChange.
 				NameAndDateConfirmationEnabled = 1
-				SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "NameAndDateChangeConfirmationRequest", "Enabled", NameAndDateConfirmationEnabled, False, False)
+				SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "NameAndDateChangeConfirmationRequest", "Enabled", NameAndDateConfirmationEnabled, False, False)
 			End If
 
 			SessionHost.SessionState.word_selected_language()
@@ -355,12 +355,12 @@ Namespace AppRoot
 			LanguageCode = "L" & Trim(Str(DefaultLanguage))
 
 			Dim appoggio As String
-			appoggio = SharedData.Carica_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "Encryption", "Visible", False)
+			appoggio = SharedData.Carica_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "Encryption", "Visible", False)
 			' The comparison is on exact text, so only "0" and "1" are kept. A missing entry, or
 			' text such as "01" or " 1", is replaced by 1 and saved.
 			If appoggio <> "1" And appoggio <> "0" Then
 				EncryptionVisible = 1
-				SharedData.Salva_Settaggi(RemoteDeviceManagement, Protocol.CommandIds.UsrFileName, "Encryption", "Visible", Trim(Str(EncryptionVisible)), False, False)
+				SharedData.Salva_Settaggi(RemoteDeviceManagement, ConfigLocations.UserFileName, "Encryption", "Visible", Trim(Str(EncryptionVisible)), False, False)
 			Else
 				EncryptionVisible = CType(Val(appoggio), Short)
 			End If
@@ -390,18 +390,18 @@ Namespace AppRoot
 
 			' The .USR extension is appended here, so UsrFileName is expected without it.
 			' StripUsrExtension removes one if present.
-			dividi_nome_file(Directory_Base_ECT() & "\USER\" & Protocol.CommandIds.UsrFileName & ".USR", nomefile, nomeshort, nomelong)
+			dividi_nome_file(Directory_Base_ECT() & "\USER\" & ConfigLocations.UserFileName & ".USR", nomefile, nomeshort, nomelong)
 
-			My.Forms.frmMDI.StatusBar.Items.Item(iMsgPosition.LeftUSRFile_StatusBarPane).Text = " " & Trim(My.Forms.frmMDI._testo_0.Text) & ": " & nomelong & " "
-			My.Forms.frmMDI.StatusBar.Items.Item(iMsgPosition.LeftUSRFile_StatusBarPane).AutoSize = True
-			My.Forms.frmMDI.StatusBar.Items.Item(iMsgPosition.LeftUSRFile_StatusBarPane).Visible = True
+			frmMDI.StatusBar.Items.Item(iMsgPosition.LeftUSRFile_StatusBarPane).Text = " " & Trim(frmMDI._testo_0.Text) & ": " & nomelong & " "
+			frmMDI.StatusBar.Items.Item(iMsgPosition.LeftUSRFile_StatusBarPane).AutoSize = True
+			frmMDI.StatusBar.Items.Item(iMsgPosition.LeftUSRFile_StatusBarPane).Visible = True
 		End Sub
 
 		Public Sub StripUsrExtension()
 			' The name must be longer than ".USR" itself, and the match ignores case. So
 			' "Plant.usr" becomes "Plant", while a name that is only ".USR" is kept.
-			If Len(Protocol.CommandIds.UsrFileName) > Len(".USR") AndAlso UCase(Protocol.CommandIds.UsrFileName).EndsWith(".USR") Then
-				Protocol.CommandIds.UsrFileName = Left(Protocol.CommandIds.UsrFileName, Len(Protocol.CommandIds.UsrFileName) - Len(".USR"))
+			If Len(ConfigLocations.UserFileName) > Len(".USR") AndAlso UCase(ConfigLocations.UserFileName).EndsWith(".USR") Then
+				ConfigLocations.UserFileName = Left(ConfigLocations.UserFileName, Len(ConfigLocations.UserFileName) - Len(".USR"))
 			End If
 		End Sub
 		#End Region
@@ -444,19 +444,19 @@ Namespace AppRoot
 			' Service mode skips the main window and the device list, and loads variables without
 			' a user file. StartupPreliminarOperations below runs in both modes.
 			If IsServiceMode = False Then
-				My.Forms.frmMDI.Show()
+				frmMDI.Show()
 				SendDebugMessage(5, "Mem 16")
-				SharedData.LoadDeviceList(My.Forms.frmMDI, RemoteDeviceManagement, UiState.MainFormState.IsSamplingEnabled(), False, True, False)
+				SharedData.LoadDeviceList(frmMDI, RemoteDeviceManagement, UiState.MainFormState.IsSamplingEnabled(), False, True, False)
 				SendDebugMessage(5, "Mem 17")
 
 				' These three checks must stay in this order, since each later one reads the
 				' dataset or table that the one before proved present. Any failure shows the
 				' device list error and ends the process.
-				If SharedData.DevicesDataSet Is Nothing Then Messaging.MessageBoxes.WS4_MsgBox(My.Forms.frmMDI, StartupSupport.StartupResources.ErrorTitle, StartupSupport.StartupResources.DeviceListErrorText, LanguageCode, MsgBoxStyle.OkOnly, 12) : End
+				If SharedData.DevicesDataSet Is Nothing Then Messaging.MessageBoxes.WS4_MsgBox(frmMDI, StartupSupport.StartupResources.ErrorTitle, StartupSupport.StartupResources.DeviceListErrorText, LanguageCode, MsgBoxStyle.OkOnly, 12) : End
 				'*** Controllo devices caricati *** 26/04/07
-				If SharedData.DevicesDataSet.Tables.Count = 0 Then Messaging.MessageBoxes.WS4_MsgBox(My.Forms.frmMDI, StartupSupport.StartupResources.ErrorTitle, StartupSupport.StartupResources.DeviceListErrorText, LanguageCode, MsgBoxStyle.OkOnly, 12) : End
+				If SharedData.DevicesDataSet.Tables.Count = 0 Then Messaging.MessageBoxes.WS4_MsgBox(frmMDI, StartupSupport.StartupResources.ErrorTitle, StartupSupport.StartupResources.DeviceListErrorText, LanguageCode, MsgBoxStyle.OkOnly, 12) : End
 				'*** Controllo devices caricati *** 26/04/07
-				If SharedData.DevicesDataSet.Tables("Devices").Rows.Count = 0 Then Messaging.MessageBoxes.WS4_MsgBox(My.Forms.frmMDI, StartupSupport.StartupResources.ErrorTitle, StartupSupport.StartupResources.DeviceListErrorText, LanguageCode, MsgBoxStyle.OkOnly, 10, Nothing) : End
+				If SharedData.DevicesDataSet.Tables("Devices").Rows.Count = 0 Then Messaging.MessageBoxes.WS4_MsgBox(frmMDI, StartupSupport.StartupResources.ErrorTitle, StartupSupport.StartupResources.DeviceListErrorText, LanguageCode, MsgBoxStyle.OkOnly, 10, Nothing) : End
 
 				DeviceLoading.DeviceListLoader.InitializeDeviceList()
 				SendDebugMessage(5, "Mem 18")
@@ -491,7 +491,7 @@ Namespace AppRoot
 					If UiState.MainFormState.StartupPhase = 1 Then UiState.MainFormState.StartupPhase = 2
 					SendDebugMessage(5, "Mem 24")
 				End If
-				My.Forms.frmMDI.Enabled = True
+				frmMDI.Enabled = True
 				SendDebugMessage(5, "Mem 25")
 			ElseIf Not AppStateHost.StartupState.StartupCancelled Then
 				Protocol.CommandIds.StartupTimer.Enabled = True

@@ -29,10 +29,10 @@ Module DeviceHelpers
         VersioneArray_letti = New Byte() {}
         Dati_Elem = New CalneZa.AddressS()
 
-        Letto = PriteVia.StartupModule.DeviceList(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(JalriRia.MainFormController._isDeviceMode, Nome_Dispositivo, False, True).IsOK
+        Letto = PriteVia.StartupModule.ServerNodes(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(JalriRia.MainFormController._isDeviceMode, Nome_Dispositivo, False, True).IsOK
 
         If Not Letto Then
-            PriteVia.StartupModule.DeviceList(0).ECTCommObj.MessaggioProblemaComunicazione(Nome_Dispositivo, MessageTexts.DialogTexts.ApplicationName, PriteVia.StartupModule.DefaultLanguageId, "", False)
+            PriteVia.StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(Nome_Dispositivo, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.DefaultLanguageId, "", False)
             Return False
         Else
             indirizzo_prova = indirizzo
@@ -43,7 +43,7 @@ Module DeviceHelpers
             ' failed reads and resets after each success, so the loop gives up after the 11th
             ' failure in a row, with a 500 ms pause after each failure.
             While CNT_x < 32
-                If PriteVia.StartupModule.DeviceList(0).ECTCommObj.SCO_ReadCAN_versioni(JalriRia.MainFormController._isDeviceMode, Nome_Dispositivo, indirizzo_prova, 4,
+                If PriteVia.StartupModule.ServerNodes(0).ECTCommObj.SCO_ReadCAN_versioni(JalriRia.MainFormController._isDeviceMode, Nome_Dispositivo, indirizzo_prova, 4,
                             VersioneArray_letti, Esito_Lettura) = 4 Then
                     CNT = 0
                     VersioneArray(CNT_x + 0) = VersioneArray_letti(1)
@@ -83,7 +83,7 @@ Module DeviceHelpers
             checksum_buffer_lungo_calcolato = checksum_buffer_lungo_calcolato Xor 255
 
             If VersioneArray(13) <> checksum_buffer_lungo_calcolato Then
-                ControlHelper.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.ModuleName, MessageTexts.DialogTexts.ApplicationName,
+                CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile,
                     PriteVia.StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 82, Nothing)
                 Return False
             Else
@@ -97,8 +97,8 @@ Module DeviceHelpers
                 Do While VersioneTabella_FW <> VersioneTabella_Letta
                     ' Keeps asking until the operator's entry matches the version read from the
                     ' device. An empty entry or the error flag makes the function return False.
-                    VersioneTabella_FW = Trim(ControlHelper.MessageBoxHelper.ReadInputValue(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.ModuleName,
-                                MessageTexts.DialogTexts.ApplicationName, PriteVia.StartupModule.LanguageCode, 3,
+                    VersioneTabella_FW = Trim(CalneZa.MessageModule.MessageBoxHelper.ReadInputValue(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile,
+                                MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, 3,
                                 New String() {" (Map:" & Str(Indice_Mappa) & ")"},
                                 "", "", ERR_tabella_diversa, True))
 
@@ -129,11 +129,11 @@ Module DeviceHelpers
         Dim Nome_Tabella As String
         Dim letto As Boolean
 
-        letto = PriteVia.StartupModule.DeviceList(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(JalriRia.MainFormController._isDeviceMode, Nome_Dispositivo, False, True).IsOK
+        letto = PriteVia.StartupModule.ServerNodes(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(JalriRia.MainFormController._isDeviceMode, Nome_Dispositivo, False, True).IsOK
 
         If letto = True Then
             Nome_Tabella = ""
-            letto = PriteVia.StartupModule.DeviceList(0).ECTCommObj.SCO_ReadSWNAmeString(JalriRia.MainFormController._isDeviceMode, Nome_Dispositivo, indirizzo,
+            letto = PriteVia.StartupModule.ServerNodes(0).ECTCommObj.SCO_ReadSWNAmeString(JalriRia.MainFormController._isDeviceMode, Nome_Dispositivo, indirizzo,
                                                        Indice_Mappa, Nome_Tabella)
             If letto = True Then
                 Return Nome_Tabella
@@ -175,14 +175,14 @@ Module DeviceHelpers
                 ' The table start address is read only after the XML loads and the server
                 ' connection returns Ok. Otherwise Indirizzo_Tabella keeps its initialized value.
                 If JalriRia.MainFormController.ConnectToServer(False) = MsgBoxResult.Ok Then
-                    Indirizzo_Tabella = PriteVia.StartupModule.DeviceList(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(JalriRia.MainFormController._isDeviceMode, Nome_Dispositivo, False, True)
+                    Indirizzo_Tabella = PriteVia.StartupModule.ServerNodes(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(JalriRia.MainFormController._isDeviceMode, Nome_Dispositivo, False, True)
                 End If
             End If
 
             If Not Indirizzo_Tabella.IsOK Then
                 ' The communication message is shown only when Mostra_Messaggio is True, because
                 ' it is passed as the last argument.
-                PriteVia.StartupModule.DeviceList(0).ECTCommObj.MessaggioProblemaComunicazione(Nome_Dispositivo, MessageTexts.DialogTexts.ApplicationName, PriteVia.StartupModule.DefaultLanguageId, "", Mostra_Messaggio)
+                PriteVia.StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(Nome_Dispositivo, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.DefaultLanguageId, "", Mostra_Messaggio)
                 Risultato = False
             Else
                 Risultato = True

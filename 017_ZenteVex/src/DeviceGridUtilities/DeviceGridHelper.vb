@@ -136,7 +136,7 @@ Module DeviceGridHelper
     End Function
 
     Public Function GetLocalizedMenuText(ByVal formName As String, ByVal itemName As String, Optional ByVal parameters() As String = Nothing) As String
-        Return GetMenuItem(DialogTexts.MenuTextsData, formName, StartupModule.LanguageCode, itemName, "", parameters)
+        Return GetMenuItem(DialogTexts.AppMenuFile, formName, StartupModule.LanguageCode, itemName, "", parameters)
     End Function
 #End Region
 
@@ -154,8 +154,8 @@ Module DeviceGridHelper
         Try
             ' An empty stored value means nothing was saved yet, and the caller's default column
             ' stays in effect.
-            If Not StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.SettingsFilePath, section, grid.Name & "_SortColumnIndex", False) = "" Then
-                columnIndex = StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.SettingsFilePath, section, grid.Name & "_SortColumnIndex", False)
+            If Not StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, section, grid.Name & "_SortColumnIndex", False) = "" Then
+                columnIndex = StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, section, grid.Name & "_SortColumnIndex", False)
 
             End If
 
@@ -165,8 +165,8 @@ Module DeviceGridHelper
         End Try
 
         Try
-            If Not StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.SettingsFilePath, section, grid.Name & "_SortDirection", False) = "" Then
-                direction = StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.SettingsFilePath, section, grid.Name & "_SortDirection", False)
+            If Not StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, section, grid.Name & "_SortDirection", False) = "" Then
+                direction = StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, section, grid.Name & "_SortDirection", False)
 
             End If
 
@@ -196,11 +196,11 @@ Module DeviceGridHelper
         If Not isRestoringSort Then
             Select Case grid.SortedColumn.HeaderCell.SortGlyphDirection
                 Case SortOrder.Ascending, SortOrder.Descending
-                    StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.SettingsFilePath, section, grid.Name & "_SortColumnIndex", grid.SortedColumn.Index, False, False)
+                    StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, section, grid.Name & "_SortColumnIndex", grid.SortedColumn.Index, False, False)
                     ' SortGlyphDirection is 1 for Ascending and 2 for Descending, so subtracting 1
                     ' stores 0 or 1. That matches the ListSortDirection value RestoreSortSettings
                     ' passes back to grid.Sort.
-                    StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.SettingsFilePath, section, grid.Name & "_SortDirection", grid.SortedColumn.HeaderCell.SortGlyphDirection - 1, False, False)
+                    StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, section, grid.Name & "_SortDirection", grid.SortedColumn.HeaderCell.SortGlyphDirection - 1, False, False)
             End Select
         End If
 
@@ -284,17 +284,17 @@ Module DeviceGridHelper
     Public Sub ShowAuthorizationFailureMessage(ByVal menuData As DataSet, ByVal messageData As DataSet, ByVal language As String, Optional ByVal parameters() As String = Nothing)
         ' Only the first result's failure reason is read. A reason not listed here shows no
         ' message.
-        Select Case StartupModule.Risultati(0).ECTCommObj.RisultatoLetturaAutorizzazioni_RagioneFallimento
+        Select Case StartupModule.ServerNodes(0).ECTCommObj.RisultatoLetturaAutorizzazioni_RagioneFallimento
             Case RAGIONE_FALLIMENTO.SCONOSCIUTO
-                MessageBoxHelper.ScriviMessaggio(AppForms.AppContext.MainFormContainer.frmMDI, menuData, messageData, language, MsgBoxStyle.OkOnly, 1400, parameters)
+                CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, menuData, messageData, language, MsgBoxStyle.OkOnly, 1400, parameters)
             Case RAGIONE_FALLIMENTO.RETE
-                MessageBoxHelper.ScriviMessaggio(AppForms.AppContext.MainFormContainer.frmMDI, menuData, messageData, language, MsgBoxStyle.OkOnly, 1401, parameters)
+                CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, menuData, messageData, language, MsgBoxStyle.OkOnly, 1401, parameters)
             Case RAGIONE_FALLIMENTO.PORTA_SERIALE
-                MessageBoxHelper.ScriviMessaggio(AppForms.AppContext.MainFormContainer.frmMDI, menuData, messageData, language, MsgBoxStyle.OkOnly, 1402, parameters)
+                CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, menuData, messageData, language, MsgBoxStyle.OkOnly, 1402, parameters)
             Case RAGIONE_FALLIMENTO.PC_BLOCCATO
-                MessageBoxHelper.ScriviMessaggio(AppForms.AppContext.MainFormContainer.frmMDI, menuData, messageData, language, MsgBoxStyle.OkOnly, 1403, parameters)
+                CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, menuData, messageData, language, MsgBoxStyle.OkOnly, 1403, parameters)
             Case RAGIONE_FALLIMENTO.SOFTDOG
-                MessageBoxHelper.ScriviMessaggio(AppForms.AppContext.MainFormContainer.frmMDI, menuData, messageData, language, MsgBoxStyle.OkOnly, 1404, parameters)
+                CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, menuData, messageData, language, MsgBoxStyle.OkOnly, 1404, parameters)
         End Select
 
 
@@ -311,7 +311,7 @@ Module DeviceGridHelper
             If IO.File.Exists(GET_Directory_Installation_ECT("") & "\Bin\MelvaFen.exe") Then
                 ' The confirmation defaults to No, and the file is only changed after an explicit
                 ' Yes.
-                If MessageBoxHelper.ScriviMessaggio(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.MenuTextsData, DialogTexts.MessageTextsData, StartupModule.LanguageCode, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 230, Nothing) = MsgBoxResult.Yes Then
+                If CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 230, Nothing) = MsgBoxResult.Yes Then
                     Dim data As New DataSet
                     data.ReadXml(filePath)
 

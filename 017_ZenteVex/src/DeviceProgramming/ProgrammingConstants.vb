@@ -70,7 +70,7 @@ Module ProgrammingConstants
     ''' when the grid has no rows.
     ''' </summary>
     Public Sub SelectDeviceRow(ByRef Grid As AdvancedDataGridView.TreeGridView, ByVal TargetName As String, ByVal TargetKey As String)
-        If ApplicationContext.ConfigLocations.GetTreeGridRowsCount(Grid) <> 0 Then
+        If ApplicationContext.ConfigLocations.CountRows(Grid) <> 0 Then
             Dim TargetIndex As Integer = ApplicationContext.ConfigLocations.IfTargetIsSelected_getTarget_Index(TargetName, TargetKey)
             Dim BootFilePath As String = ApplicationContext.ConfigLocations.IfTargetIsSelected_getBoot_File_Full_Path(TargetName, TargetKey)
             Dim Found As Boolean
@@ -212,11 +212,11 @@ Module ProgrammingConstants
     Public Sub ClearSettings(ByVal MasterDeviceName As String, ByVal Device_ID As String)
         Dim i As Byte
         For i = 0 To 1
-            StartupModule.SharedData.Cancella_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SettingsPath, MasterDeviceName, Device_ID & Trim(Str(i)), False)
-            StartupModule.SharedData.Cancella_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SettingsPath, MasterDeviceName, Device_ID & Trim(Str(i)) & "Name", False)
+            StartupModule.SharedData.Cancella_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, MasterDeviceName, Device_ID & Trim(Str(i)), False)
+            StartupModule.SharedData.Cancella_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, MasterDeviceName, Device_ID & Trim(Str(i)) & "Name", False)
         Next
-        StartupModule.SharedData.Cancella_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SettingsPath, MasterDeviceName, Device_ID, False)
-        StartupModule.SharedData.Cancella_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SettingsPath, MasterDeviceName, Device_ID & "Name", False)
+        StartupModule.SharedData.Cancella_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, MasterDeviceName, Device_ID, False)
+        StartupModule.SharedData.Cancella_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, MasterDeviceName, Device_ID & "Name", False)
     End Sub
 
     ''' <summary>
@@ -591,10 +591,10 @@ Module ProgrammingConstants
 
                     Dim MasterDeviceNameStringResult As String = ""
                     Dim IsLinux As Boolean
-                    Get_MainDevice_Properties_ByDeviceName(StartupModule.SharedData, StartupModule.CommChannels(0).ECTCommObj, ApplicationContext.ConfigLocations.DevicesRootPath, False, IsLinux, False, False, Calibration_Table_DB, IsEncrypted, Requested_Device_Name, MasterDeviceNameStringResult)
+                    Get_MainDevice_Properties_ByDeviceName(StartupModule.SharedData, StartupModule.ServerNodes(0).ECTCommObj, ApplicationContext.ConfigLocations.DevicesRootPath, False, IsLinux, False, False, Calibration_Table_DB, IsEncrypted, Requested_Device_Name, MasterDeviceNameStringResult)
 
                     Dim CalibrationObj As New Calibration(StartupModule.DefaultLanguageId, _
-                                               StartupModule.CommChannels(0).ECTCommObj, _
+                                               StartupModule.ServerNodes(0).ECTCommObj, _
                                                StartupModule.IsUpdateAvailable, StartupModule.SharedData, StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.DevicesRootPath)
 
                     CalibrationObj.Requested_Calibration_Type_assignment = Requested_Calibration_Type
@@ -646,19 +646,19 @@ Module ProgrammingConstants
 
                     Dim MasterDeviceNameStringResult As String = ""
                     Dim IsLinux As Boolean
-                    Get_MainDevice_Properties_ByDeviceName(StartupModule.SharedData, StartupModule.CommChannels(0).ECTCommObj, ApplicationContext.ConfigLocations.DevicesRootPath, False, IsLinux, False, False, Data_Table_DB, IsEncrypted, Requested_Device_Name, MasterDeviceNameStringResult)
+                    Get_MainDevice_Properties_ByDeviceName(StartupModule.SharedData, StartupModule.ServerNodes(0).ECTCommObj, ApplicationContext.ConfigLocations.DevicesRootPath, False, IsLinux, False, False, Data_Table_DB, IsEncrypted, Requested_Device_Name, MasterDeviceNameStringResult)
 
                     If calseed <> "" Then
                         Dim ListOfFileToPrg As New List(Of String)
                         Dim MapFlag As Boolean
-                        If ApplicationContext.ConfigLocations.MdiHost.Gestione_frmTrasTable_SAVE_MAP_NK(AppForms.AppContext.MainFormContainer.frmMDI, False, 0, Data_Table_DB, IsEncrypted, Requested_Device_Name, calseed, Requested_Calibration_Type, Requested_Target_CF, Requested_Output_File, MapFlag, ListOfFileToPrg, CInt(StartupModule.CrpOutputEnabled), True) Then
+                        If ApplicationContext.ConfigLocations.ProgramManager.Gestione_frmTrasTable_SAVE_MAP_NK(AppForms.AppContext.MainFormContainer.frmMDI, False, 0, Data_Table_DB, IsEncrypted, Requested_Device_Name, calseed, Requested_Calibration_Type, Requested_Target_CF, Requested_Output_File, MapFlag, ListOfFileToPrg, CInt(StartupModule.CrpOutputEnabled), True) Then
                             err = 0
                         End If
                     Else
                         Dim FirmwareFlag As Boolean
                         Dim NewOtherList As New List(Of String)
 
-                        ApplicationContext.ConfigLocations.MdiHost.Gestione_frmTrasTable_SAVE_FIRMWARE_NK(AppForms.AppContext.MainFormContainer.frmMDI, False, 0, Data_Table_DB, IsEncrypted, Requested_Device_Name, Target_RecFile, CInt(StartupModule.CrpOutputEnabled), True, Requested_Output_File, FirmwareFlag, NewOtherList)
+                        ApplicationContext.ConfigLocations.ProgramManager.Gestione_frmTrasTable_SAVE_FIRMWARE_NK(AppForms.AppContext.MainFormContainer.frmMDI, False, 0, Data_Table_DB, IsEncrypted, Requested_Device_Name, Target_RecFile, CInt(StartupModule.CrpOutputEnabled), True, Requested_Output_File, FirmwareFlag, NewOtherList)
                     End If
 
                     Data_Table_DB.Dispose()
@@ -704,7 +704,7 @@ Module ProgrammingConstants
     ''' </summary>
     Public Function ProgramDevice(ByVal OwnerForm As Form, ByVal ProgramTarget As Boolean, ByVal TargetFile As String, ByVal TargetPath As String, ByVal CheckSumPattern As UInt32, ByVal TargetName As String, ByVal CheckSumOffset As Byte, ByVal CalibrationFile As String, ByVal AuxFile As String, ByVal CalibrationType As Integer, ByVal TargetCF As Integer, ByVal DeviceName As String, ByVal AuxDeviceName As String, ByVal Instructions() As Instruction, ByVal Variables() As KeyValue, ByVal MasterID As Integer, ByVal MasterAddress As String, ByVal DeviceSerial As String, ByRef ResultFlag As Boolean, ByRef StatusFlag As Boolean) As Integer
         Dim Result As Integer = 1
-        Result = ApplicationContext.ConfigLocations.MdiHost.OmniProgram(OwnerForm, StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ProgramTarget, TargetFile, TargetPath, CheckSumPattern, TargetName, CheckSumOffset, CalibrationFile, AuxFile, CalibrationType, TargetCF, DeviceName, AuxDeviceName, DongleStartup.CommandFlags.ActiveFlags, MasterID, MasterAddress, DeviceSerial, CInt(StartupModule.CrpOutputEnabled), Instructions, Variables, ResultFlag, StatusFlag)
+        Result = ApplicationContext.ConfigLocations.ProgramManager.OmniProgram(OwnerForm, StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ProgramTarget, TargetFile, TargetPath, CheckSumPattern, TargetName, CheckSumOffset, CalibrationFile, AuxFile, CalibrationType, TargetCF, DeviceName, AuxDeviceName, DongleStartup.CommandFlags.ActiveFlags, MasterID, MasterAddress, DeviceSerial, CInt(StartupModule.CrpOutputEnabled), Instructions, Variables, ResultFlag, StatusFlag)
         Return Result
     End Function
 
@@ -725,7 +725,7 @@ Module ProgrammingConstants
         With StartupModule.SharedData
             If .MyReadXML_device_MACRO(AppForms.AppContext.MainFormContainer.frmMDI, StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, TransTabDS, ID, IsEncoded, 0, False, False, 0, 0, True, IsEncrypted, False, False) Then
                 Dim MasterDeviceNameStringResult As String = ""
-                Get_MainDevice_Properties_ByDeviceName(StartupModule.SharedData, StartupModule.CommChannels(0).ECTCommObj, ApplicationContext.ConfigLocations.DevicesRootPath, False, IsLinux, False, False, TransTabDS, IsEncrypted, ID, MasterDeviceNameStringResult)
+                Get_MainDevice_Properties_ByDeviceName(StartupModule.SharedData, StartupModule.ServerNodes(0).ECTCommObj, ApplicationContext.ConfigLocations.DevicesRootPath, False, IsLinux, False, False, TransTabDS, IsEncrypted, ID, MasterDeviceNameStringResult)
                 'Get the str record configuration
 
                 Dim MemoryMapDT As DataTable = TransTabDS.Tables("MemoryMap")
@@ -743,7 +743,7 @@ Module ProgrammingConstants
                         ' StartRowIndex 0 or less takes every filtered row. Otherwise only that
                         ' row counts, one-based: 2 takes the second filtered row.
                         If (StartRowIndex <= 0) Or (StartRowIndex = SrecIndex + 1) Then
-                            Dim SRECStartAddressAS As AddressS = StartupModule.CommChannels(0).ECTCommObj.Get_XA_AMMStartAddress(JalriRia.MainFormController._isDeviceMode, MasterDeviceNameStringResult, TEMP_MemoryMapDR(SrecIndex), "SRecordStartAddress")
+                            Dim SRECStartAddressAS As AddressS = StartupModule.ServerNodes(0).ECTCommObj.Get_XA_AMMStartAddress(JalriRia.MainFormController._isDeviceMode, MasterDeviceNameStringResult, TEMP_MemoryMapDR(SrecIndex), "SRecordStartAddress")
                             Dim SRECMaxSizeString As String = StringaNonNull(TEMP_MemoryMapDR(SrecIndex), "SRecordMaxSize")
                             Dim SRECFillString As String = StringaNonNull(TEMP_MemoryMapDR(SrecIndex), "SRecordFill")
                             ' A bad address, or an empty size or fill, in any row in scope fails
@@ -790,7 +790,7 @@ Module ProgrammingConstants
                         Else
                             Dim frm As New FrmListaStringhePlain
 
-                            Carico_lingua_form(MessageTexts.DialogTexts.Aircraft, StartupModule.LanguageCode, frm, "frmListaStringhePlain", False)
+                            Carico_lingua_form(MessageTexts.DialogTexts.AppMenuFile, StartupModule.LanguageCode, frm, "frmListaStringhePlain", False)
                             With frm
                                 .SearchVisible = False
                                 .My_MultiSelectFlag = False '= Allows only one string to be selected (Default is TRUE)

@@ -242,7 +242,7 @@ Namespace FormHost
             MemoryInterfaceStore.ExportPage(StartupModule.SharedData.Carica_Settaggi(
                     StartupModule.RemoteDeviceManager,
                     StartupModule.DeviceAlterMode,
-                    ConfigLocations.DeviceFolder,
+                    ConfigLocations.UserFileName,
                     "MemoryInterface",
                     "CurrentPage",
                     False))
@@ -273,7 +273,7 @@ Namespace FormHost
             StartupModule.SharedData.Salva_Settaggi(
                     StartupModule.RemoteDeviceManager,
                     StartupModule.DeviceAlterMode,
-                    ConfigLocations.DeviceFolder,
+                    ConfigLocations.UserFileName,
                     "CRPOutput",
                     "Enabled",
                     CStr(StartupModule.CrpOutputEnabled),
@@ -283,7 +283,7 @@ Namespace FormHost
             If (StartupModule.SharedData.Carica_Settaggi(
                 StartupModule.RemoteDeviceManager,
                 StartupModule.DeviceAlterMode,
-                ConfigLocations.DeviceFolder,
+                ConfigLocations.UserFileName,
                 "MemoryInterface",
                 "CurrentPage",
                 False) = "settingsmenu") AndAlso MainPanel.Controls.Count > 0 Then

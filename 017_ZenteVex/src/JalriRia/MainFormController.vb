@@ -58,7 +58,7 @@ Module MainFormController
             CalneZa.EvneZa.Carico_lingua_form(AppMenuFile, LanguageCode, frmMDI, frmMDI.Name, False)
         End If
 
-        CommChannels(0).ECTCommObj.InizializzaVariabiliComunicazioneParallela()
+        ServerNodes(0).ECTCommObj.InizializzaVariabiliComunicazioneParallela()
 
         '******************************************************************************
         '           ISTANZIO l'istanza della classe di comunicazione di livello basso
@@ -171,7 +171,7 @@ Module MainFormController
                     If (My.Computer.Clock.TickCount - _lastCommCheckTime) > _commCheckTimeout Then
                         CalneZa.CommonModuleAC.ValutoSeInibireStandBy()
                         If Not MainMenuNotifier.FlagTen Then
-                            If Not CommChannels(0).ECTCommObj.SCO_IlClientEstConnessoAlServer(False) Then
+                            If Not ServerNodes(0).ECTCommObj.SCO_IlClientEstConnessoAlServer(False) Then
                                 CalneZa.MessageModule.SendDebugMessage(5, "Unreacheable server - Closing communication")
                                 ConnectionServices.ConnectionManager.CloseCommunication()
                                 SetLineStatus(4)
@@ -291,8 +291,8 @@ Module MainFormController
 
     Public Function IsEthernetDevice(ByVal FileToDecode As String) As Boolean
         ' A key that is not in DevIDVAR returns False instead of failing the lookup.
-        If (CommChannels(0).ECTCommObj.DevIDVAR.ContainsKey(FileToDecode) = True) Then
-            If (CommChannels(0).ECTCommObj.DevIDVAR(FileToDecode).LineString_Application = "ETHERNET") Then
+        If (ServerNodes(0).ECTCommObj.DevIDVAR.ContainsKey(FileToDecode) = True) Then
+            If (ServerNodes(0).ECTCommObj.DevIDVAR(FileToDecode).LineString_Application = "ETHERNET") Then
                 IsEthernetDevice = True
             Else
                 IsEthernetDevice = False
@@ -321,15 +321,15 @@ Module MainFormController
 
 
         If (Len(Idxs) <> 0) Then
-            CommChannels(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(_isDeviceMode, Idxs, True, True)
+            ServerNodes(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(_isDeviceMode, Idxs, True, True)
 
-            If (CommChannels(0).ECTCommObj.DevIDVAR(Idxs).SourceError > 0) Then
+            If (ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).SourceError > 0) Then
                 Comando2 = "FW error: "
                 ' Error 1 lists both firmware IDs. Error 2 notes an unknown device ID. Any other
                 ' positive code gives only "FW error: ".
-                Select Case (CommChannels(0).ECTCommObj.DevIDVAR(Idxs).SourceError)
+                Select Case (ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).SourceError)
                     Case 1
-                        Comando2 = Comando2 & vbCrLf & "DEV FW ID:" & CommChannels(0).ECTCommObj.DevIDVAR(Idxs).SourceIDValue & vbCrLf & "ECU FW ID:" & CommChannels(0).ECTCommObj.DevIDVAR(Idxs).SourceErrorText
+                        Comando2 = Comando2 & vbCrLf & "DEV FW ID:" & ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).SourceIDValue & vbCrLf & "ECU FW ID:" & ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).SourceErrorText
                     Case 2
                         Comando2 = Comando2 & "DEV FW ID ?"
                 End Select
@@ -343,22 +343,22 @@ Module MainFormController
             End If
 
             Dim App_Ext_Can_Id_flag_str As String = ""
-            If (CommChannels(0).ECTCommObj.DevIDVAR(Idxs).App_Extended_CAN_Id_Flag = True) Then
+            If (ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).App_Extended_CAN_Id_Flag = True) Then
                 App_Ext_Can_Id_flag_str = " (29BIT)"
             End If
             If (_isDeviceMode = True) Then
-                If (CommChannels(0).ECTCommObj.DevIDVAR(Idxs).StaticTableStartAddress.IsOK()) Then
-                    If (CommChannels(0).ECTCommObj.DevIDVAR(Idxs).LineState_Application = False) Then
+                If (ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).StaticTableStartAddress.IsOK()) Then
+                    If (ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).LineState_Application = False) Then
                         Comando1 = "!"
                     Else
                         Comando1 = ""
                     End If
-                    If (CommChannels(0).ECTCommObj.DevIDVAR(Idxs).BitRateState_Application = False) Then
+                    If (ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).BitRateState_Application = False) Then
                         Comando4 = "!"
                     Else
                         Comando4 = ""
                     End If
-                    If (CommChannels(0).ECTCommObj.DevIDVAR(Idxs).LineState_Application = False) Or (CommChannels(0).ECTCommObj.DevIDVAR(Idxs).BitRateState_Application = False) Then
+                    If (ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).LineState_Application = False) Or (ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).BitRateState_Application = False) Then
                         BackColor = Color.Yellow
                         ForeColor = Color.Red
                         Stato = False
@@ -368,50 +368,50 @@ Module MainFormController
                     End If
                     Dim BitRateStr2 As String = ""
                     ' ETHERNET lines carry no bit rate, so that field is omitted.
-                    If (Trim(CommChannels(0).ECTCommObj.DevIDVAR(Idxs).LineString_Application) <> "ETHERNET") Then
-                        BitRateStr2 = "," & Comando4 & Trim(Str(CommChannels(0).ECTCommObj.DevIDVAR(Idxs).BitRate_Application)) & Comando4
+                    If (Trim(ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).LineString_Application) <> "ETHERNET") Then
+                        BitRateStr2 = "," & Comando4 & Trim(Str(ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).BitRate_Application)) & Comando4
                     End If
                     ' For example, ask 0x7E0, answer 0x7E8, line CAN and rate 500000 give "ID
                     ' 0x7E0,0x7E8,CAN,500000". Hex adds no leading zeros. A field whose state is
                     ' invalid is wrapped in "!", as in "!CAN!".
-                    LineaCommStr = "ID 0x" & Hex(CommChannels(0).ECTCommObj.DevIDVAR(Idxs).DB_AskBaseCANId_Application) & ",0x" & Hex(CommChannels(0).ECTCommObj.DevIDVAR(Idxs).DB_AnswerBaseCANId_Application) & App_Ext_Can_Id_flag_str & "," & Comando1 & Trim(CommChannels(0).ECTCommObj.DevIDVAR(Idxs).LineString_Application) & Comando1 & BitRateStr2
+                    LineaCommStr = "ID 0x" & Hex(ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).DB_AskBaseCANId_Application) & ",0x" & Hex(ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).DB_AnswerBaseCANId_Application) & App_Ext_Can_Id_flag_str & "," & Comando1 & Trim(ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).LineString_Application) & Comando1 & BitRateStr2
 
                     ToolTipStr = Comando2
                 Else
 
                     BackColor = Color.Yellow
                     ForeColor = Color.Red
-                    If (CommChannels(0).ECTCommObj.DevIDVAR(Idxs).LineState_Application = False) Then
+                    If (ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).LineState_Application = False) Then
                         Comando1 = "!"
                     Else
                         Comando1 = ""
                     End If
-                    If (CommChannels(0).ECTCommObj.DevIDVAR(Idxs).BitRateState_Application = False) Then
+                    If (ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).BitRateState_Application = False) Then
                         Comando4 = "!"
                     Else
                         Comando4 = ""
                     End If
                     Dim BitRateStr2 As String = ""
-                    If (Trim(CommChannels(0).ECTCommObj.DevIDVAR(Idxs).LineString_Application) <> "ETHERNET") Then
-                        BitRateStr2 = "," & Comando4 & Trim(Str(CommChannels(0).ECTCommObj.DevIDVAR(Idxs).BitRate_Application)) & Comando4
+                    If (Trim(ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).LineString_Application) <> "ETHERNET") Then
+                        BitRateStr2 = "," & Comando4 & Trim(Str(ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).BitRate_Application)) & Comando4
                     End If
-                    LineaCommStr = "ID  " & Comando3 & "  0x" & Hex(CommChannels(0).ECTCommObj.DevIDVAR(Idxs).DB_AskBaseCANId_Application) & ",0x" & Hex(CommChannels(0).ECTCommObj.DevIDVAR(Idxs).DB_AnswerBaseCANId_Application) & App_Ext_Can_Id_flag_str & "," & Comando1 & Trim(CommChannels(0).ECTCommObj.DevIDVAR(Idxs).LineString_Application) & Comando1 & BitRateStr2
+                    LineaCommStr = "ID  " & Comando3 & "  0x" & Hex(ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).DB_AskBaseCANId_Application) & ",0x" & Hex(ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).DB_AnswerBaseCANId_Application) & App_Ext_Can_Id_flag_str & "," & Comando1 & Trim(ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).LineString_Application) & Comando1 & BitRateStr2
                     ToolTipStr = Comando2
                     Stato = False
                 End If
 
             Else
-                If (CommChannels(0).ECTCommObj.DevIDVAR(Idxs).LineState_Application = False) Then
+                If (ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).LineState_Application = False) Then
                     Comando1 = "!"
                 Else
                     Comando1 = ""
                 End If
-                If (CommChannels(0).ECTCommObj.DevIDVAR(Idxs).BitRateState_Application = False) Then
+                If (ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).BitRateState_Application = False) Then
                     Comando4 = "!"
                 Else
                     Comando4 = ""
                 End If
-                If (CommChannels(0).ECTCommObj.DevIDVAR(Idxs).LineState_Application = False) Or (CommChannels(0).ECTCommObj.DevIDVAR(Idxs).BitRateState_Application = False) Then
+                If (ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).LineState_Application = False) Or (ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).BitRateState_Application = False) Then
                     BackColor = Color.Yellow
                     ForeColor = Color.Red
                 Else
@@ -419,10 +419,10 @@ Module MainFormController
                     ForeColor = Color.Black
                 End If
                 Dim BitRateStr2 As String = ""
-                If (Trim(CommChannels(0).ECTCommObj.DevIDVAR(Idxs).LineString_Application) <> "ETHERNET") Then
-                    BitRateStr2 = "," & Comando4 & Trim(Str(CommChannels(0).ECTCommObj.DevIDVAR(Idxs).BitRate_Application)) & Comando4
+                If (Trim(ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).LineString_Application) <> "ETHERNET") Then
+                    BitRateStr2 = "," & Comando4 & Trim(Str(ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).BitRate_Application)) & Comando4
                 End If
-                LineaCommStr = "ID  " & Comando3 & "  0x" & Hex(CommChannels(0).ECTCommObj.DevIDVAR(Idxs).DB_AskBaseCANId_Application) & ",0x" & Hex(CommChannels(0).ECTCommObj.DevIDVAR(Idxs).DB_AnswerBaseCANId_Application) & App_Ext_Can_Id_flag_str & "," & Comando1 & Trim(CommChannels(0).ECTCommObj.DevIDVAR(Idxs).LineString_Application) & Comando1 & BitRateStr2
+                LineaCommStr = "ID  " & Comando3 & "  0x" & Hex(ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).DB_AskBaseCANId_Application) & ",0x" & Hex(ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).DB_AnswerBaseCANId_Application) & App_Ext_Can_Id_flag_str & "," & Comando1 & Trim(ServerNodes(0).ECTCommObj.DevIDVAR(Idxs).LineString_Application) & Comando1 & BitRateStr2
                 ToolTipStr = Comando2
                 Stato = False
             End If
@@ -466,22 +466,22 @@ Module MainFormController
 
         ' Acts only for ElfOriented devices whose status item carries a tooltip, which means a
         ' firmware error text was set. That text is passed as the argument of message 300.
-        If (CommChannels(0).ECTCommObj.DevIDVAR(Idx).ElfOriented = True) Then
+        If (ServerNodes(0).ECTCommObj.DevIDVAR(Idx).ElfOriented = True) Then
             If ToolStrip.ToolTipText <> "" Then
                 Dim mException(0) As String
                 mException(0) = ToolStrip.ToolTipText
 
                 Dim ret As New MsgBoxResult
-                ret = ShowMessage(frmMDI, AppMenuFile, CommonMenuFile, LanguageCode, MsgBoxStyle.Question + MsgBoxStyle.YesNo, 300, mException)
+                ret = CalneZa.MessageModule.MessageBoxHelper.ShowMessage(frmMDI, AppMenuFile, CommonMenuFile, LanguageCode, MsgBoxStyle.Question + MsgBoxStyle.YesNo, 300, mException)
 
                 If (ret = MsgBoxResult.Yes) Then
                     Dim Varname As String = ""
                     Dim Retvalue As Integer = 0
                     Dim ResultFlag As Boolean
 
-                    If DeviceScanner.ScanForDevices2(CommChannels(0).ECTCommObj, SharedData, MainMenuNotifier.ProgrammerMessageManagerName(), DeviceAlterMode, Idx, Varname, Retvalue, ResultFlag) = False Then
+                    If DeviceScanner.ScanForDevices2(ServerNodes(0).ECTCommObj, SharedData, MainMenuNotifier.ProgrammerMessageManagerName(), DeviceAlterMode, Idx, Varname, Retvalue, ResultFlag) = False Then
                         Dim args() As String = Nothing
-                        ShowMessage(frmMDI, AppMenuFile, CommonMenuFile, LanguageCode, MsgBoxStyle.Exclamation, 301, args)
+                        CalneZa.MessageModule.MessageBoxHelper.ShowMessage(frmMDI, AppMenuFile, CommonMenuFile, LanguageCode, MsgBoxStyle.Exclamation, 301, args)
                         Exit Sub
                     Else
 
@@ -489,10 +489,10 @@ Module MainFormController
                         ' depending on ResultFlag.
                         If ResultFlag Then
                             Dim args() As String = {Varname}
-                            ShowMessage(frmMDI, AppMenuFile, CommonMenuFile, LanguageCode, MsgBoxStyle.Exclamation, 302, args)
+                            CalneZa.MessageModule.MessageBoxHelper.ShowMessage(frmMDI, AppMenuFile, CommonMenuFile, LanguageCode, MsgBoxStyle.Exclamation, 302, args)
                         Else
                             Dim args() As String = {Varname}
-                            ShowMessage(frmMDI, AppMenuFile, CommonMenuFile, LanguageCode, MsgBoxStyle.Exclamation, 303, args)
+                            CalneZa.MessageModule.MessageBoxHelper.ShowMessage(frmMDI, AppMenuFile, CommonMenuFile, LanguageCode, MsgBoxStyle.Exclamation, 303, args)
                         End If
                     End If
 
@@ -525,7 +525,7 @@ Module MainFormController
                 If Not DeadWayProtocol Then
                     If ResultOfSCO_InitCommunication = MsgBoxResult.No Then
                         Dim ParametriToken(-1) As String
-                        ShowMessage(frmMDI, AppMenuFile, CommonMenuFile, LanguageCode, MsgBoxStyle.OkOnly, 1000, ParametriToken)
+                        CalneZa.MessageModule.MessageBoxHelper.ShowMessage(frmMDI, AppMenuFile, CommonMenuFile, LanguageCode, MsgBoxStyle.OkOnly, 1000, ParametriToken)
                     End If
                 End If
 
@@ -572,12 +572,12 @@ Module MainFormController
         If (EncryptionVisible = 1) Then
             If (_isDeviceMode = True) Then
                 Dim interfaceConnected As Boolean
-                interfaceConnected = CommChannels(0).ECTCommObj.SCO_InterfacciaCollegata()
+                interfaceConnected = ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata()
                 ' The interface is queried for a key only when its connection state changes; a
                 ' steady state reuses _hasInterfaceKey.
                 If interfaceConnected <> _lastInterfaceConnected Then
                     If (interfaceConnected) Then
-                        CommChannels(0).ECTCommObj.SCO_IlClientEstConnessoAlServer(True)
+                        ServerNodes(0).ECTCommObj.SCO_IlClientEstConnessoAlServer(True)
                         _hasInterfaceKey = (IsGoodInterface() = 1)
                     Else
                         _hasInterfaceKey = False
@@ -684,7 +684,7 @@ Module MainFormController
 
 
                 If ConnectToServer(True) = MsgBoxResult.Ok Then
-                    If Not CommChannels(0).ECTCommObj.SCO_IlClientEstConnessoAlServer(False) Then
+                    If Not ServerNodes(0).ECTCommObj.SCO_IlClientEstConnessoAlServer(False) Then
                         CalneZa.MessageModule.SendDebugMessage(5, "Unreacheable server ? ..")
                         DisconnectCommunication()
                     Else

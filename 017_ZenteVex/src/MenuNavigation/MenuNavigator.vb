@@ -157,7 +157,7 @@ Module MenuNavigator
                 ' Memory upload needs two checks: the feature flag, then GetProtectionStatus(). A
                 ' status of 0 shows the protection message and refuses the page.
                 If GetProtectionStatus() = 0 Then
-                    ShowMessage(frmMDI, LanguageDataSet, ProtectionMessageKey, PageLanguageCode, MsgBoxStyle.OkOnly, 99, Nothing)
+                    CalneZa.MessageModule.MessageBoxHelper.ShowMessage(frmMDI, LanguageDataSet, ProtectionMessageKey, PageLanguageCode, MsgBoxStyle.OkOnly, 99, Nothing)
                     TryOpenMenu = False
                     Exit Function
                 End If

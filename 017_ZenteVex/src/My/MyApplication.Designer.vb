@@ -16,7 +16,7 @@ Namespace My
 
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()>
         Protected Overrides Sub OnCreateMainForm()
-            Me.MainForm = My.Forms.frmMDI
+            Me.MainForm = frmMDI
         End Sub
 
     End Class

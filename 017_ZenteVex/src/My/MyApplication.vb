@@ -66,7 +66,7 @@ Namespace My
             StartupModule.IsUpdateAvailable = e.CommandLine.Contains("/DEBUGFILE")
 
             ' Carico Indirizzi Ip
-            StartupModule.Ip = TalvaLor.EvneZa.GetIps(StartupModule.IsUpdateAvailable)
+            StartupModule.ServerNodes = TalvaLor.EvneZa.GetIps(StartupModule.IsUpdateAvailable)
 
             StartupModule.RemoteDeviceManagementStarter = New RemoteDeviceManagementStartStop.RemoteDeviceManagementStartStopClass()
             Call StartupModule.RemoteDeviceManagementStarter.InitRemoting(StartupModule.RemoteDeviceManager)
@@ -169,12 +169,12 @@ Namespace My
 
             ' Mi scarico da qua, gestione app asincrona unless a load error 
 
-            ConfigLocations.ProgramManager = New TalvaLor.Programming(DialogTexts.CanChannel, DialogTexts.KLine, StartupModule.LanguageCode, StartupModule.Ip.Item(0).ECTCommObj, StartupModule.SharedData, StartupModule.RemoteDeviceManager)
+            ConfigLocations.ProgramManager = New TalvaLor.Programming(DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, StartupModule.ServerNodes.Item(0).ECTCommObj, StartupModule.SharedData, StartupModule.RemoteDeviceManager)
 
             StartupModule.ApplyEnabledState()
             If StartupModule.SilentMode = False Then
                 MemoryInterfaceStore.IsBusy = True
-                Call MemoryInterfaceStore.ExportPage(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.strParamsFile, "MemoryInterface", "CurrentPage", False))
+                Call MemoryInterfaceStore.ExportPage(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, "MemoryInterface", "CurrentPage", False))
             Else
                 ' The temporary copy named here is deleted again at the end of PublishResults.
                 StartupModule.DeviceIdentifier = System.IO.Path.GetTempFileName
@@ -197,7 +197,7 @@ Namespace My
                 Dim myMessage As String = ""
                 ' It starts True, so results are published by default.
                 Dim myPublishOutput As Boolean = True ' at least it will go into error state
-                Dim myErrorFlag As Integer = ProgrammingConstants.RunAssignments(My.Forms.frmMDI, myMessage, myPublishOutput)
+                Dim myErrorFlag As Integer = ProgrammingConstants.RunAssignments(frmMDI, myMessage, myPublishOutput)
                 If myPublishOutput Then
                     PublishResults(strParam, myErrorFlag, myMessage)
                 End If
@@ -209,7 +209,7 @@ Namespace My
             End If
 
             ' Patch to fix issue that window isn't correctly setted visibile and loaded at startup... only workaround founded yet
-            My.Forms.frmMDI.GetStartupTimer().Enabled = True
+            frmMDI.GetStartupTimer().Enabled = True
 
         End Sub
 #End Region
@@ -347,14 +347,14 @@ Namespace My
             For Each oForm As Form In Application.OpenForms
                 ' The form name is compared case-insensitively.
                 If oForm.Name.ToUpper = "frmMDI".ToUpper Then
-                    My.Forms.frmMDI.Enabled = True
+                    frmMDI.Enabled = True
                     ' TopMost is set and then cleared, with messages pumped in between, to bring
                     ' the window to the front without keeping it above others.
-                    My.Forms.frmMDI.TopMost = True
+                    frmMDI.TopMost = True
                     Application.DoEvents()
-                    My.Forms.frmMDI.TopMost = False
-                    If My.Forms.frmMDI.MainPanel.Controls.Count > 0 Then
-                        My.Forms.frmMDI.MainPanel.Controls(0).Enabled = True
+                    frmMDI.TopMost = False
+                    If frmMDI.MainPanel.Controls.Count > 0 Then
+                        frmMDI.MainPanel.Controls(0).Enabled = True
                         Application.DoEvents()
                     End If
                     ' End follows right after, so CloseAndExit is called here explicitly to
@@ -375,7 +375,7 @@ Namespace My
             If MainFormController._isDeviceMode Then
                 ' chiudo la comunicazione con il nodo
                 ' Bisogna renderla asincrona
-                StartupModule.Ip.Item(0).CloseCommunicationWithTheNode()
+                StartupModule.ServerNodes.Item(0).CloseCommunicationWithTheNode()
             End If
 
             ' Moving from state 3 to 4 makes this notification happen once.
@@ -416,7 +416,7 @@ Namespace My
 
             Dim d As TalvaLor.ECTServerNode
             ' Every entry in Ip is disposed, not just the first one used for communication.
-            For Each d In StartupModule.Ip
+            For Each d In StartupModule.ServerNodes
                 d.Dispose()
             Next
 

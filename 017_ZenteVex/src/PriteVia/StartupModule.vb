@@ -459,9 +459,9 @@ Module StartupModule
         'chiama la funzione dividi_nome_file
         dividi_nome_file(GET_Directory_Data_ECT("") & "\" & "USER" & "\" & ApplicationContext.ConfigLocations.UserFileName & ".USR", path, file, ext)
         'ToolStrip manage Usr file name
-        My.Forms.frmMDI.StatusBar.Items(0).Text = " " & Trim(My.Forms.frmMDI._testo_0.Text) & ": " & file & " "
-        My.Forms.frmMDI.StatusBar.Items(0).AutoSize = True
-        My.Forms.frmMDI.StatusBar.Items(0).Visible = True
+        frmMDI.StatusBar.Items(0).Text = " " & Trim(frmMDI._testo_0.Text) & ": " & file & " "
+        frmMDI.StatusBar.Items(0).AutoSize = True
+        frmMDI.StatusBar.Items(0).Visible = True
     End Sub
     Public Sub StripUsrExtension()
         ' Strictly greater than, so a name that is exactly ".USR" is kept rather than becoming
@@ -506,24 +506,24 @@ Module StartupModule
         ' end the program there.
         If SilentMode = False Then
             JalriRia.MainFormController.InitializeApplication()
-            My.Forms.frmMDI.Show()
+            frmMDI.Show()
             SendDebugMessage(5, "Mem 16")
-            SharedData.LoadDeviceList(My.Forms.frmMDI, RemoteDeviceManager, DeviceAlterMode, App.Notifications.MainMenuNotifier.ProgrammerMessageManagerName(), False, True, False)
+            SharedData.LoadDeviceList(frmMDI, RemoteDeviceManager, DeviceAlterMode, App.Notifications.MainMenuNotifier.ProgrammerMessageManagerName(), False, True, False)
             SendDebugMessage(5, "Mem 17")
             If SharedData.DevicesDataSet Is Nothing Then
-                ControlHelper.MessageBoxHelper.ShowMessage(My.Forms.frmMDI, MessageTexts.DialogTexts.MessageTable, MessageTexts.DialogTexts.CaptionTable, LanguageCode, MsgBoxStyle.OkOnly, 12)
+                CalneZa.MessageModule.MessageBoxHelper.ShowMessage(frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, LanguageCode, MsgBoxStyle.OkOnly, 12)
                 End
             End If
             ' These checks must stay in this order, because each later line dereferences what the
             ' earlier one verified: the data set, then its tables, then the Devices rows.
             If SharedData.DevicesDataSet.Tables.Count = 0 Then
-                ControlHelper.MessageBoxHelper.ShowMessage(My.Forms.frmMDI, MessageTexts.DialogTexts.MessageTable, MessageTexts.DialogTexts.CaptionTable, LanguageCode, MsgBoxStyle.OkOnly, 12)
+                CalneZa.MessageModule.MessageBoxHelper.ShowMessage(frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, LanguageCode, MsgBoxStyle.OkOnly, 12)
                 End
             End If
             ' An empty Devices table ends the program with a different message from a missing data
             ' set.
             If SharedData.DevicesDataSet.Tables("Devices").Rows.Count = 0 Then
-                ControlHelper.MessageBoxHelper.ShowMessage(My.Forms.frmMDI, MessageTexts.DialogTexts.MessageTable, MessageTexts.DialogTexts.CaptionTable, LanguageCode, MsgBoxStyle.OkOnly, 10, Nothing)
+                CalneZa.MessageModule.MessageBoxHelper.ShowMessage(frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, LanguageCode, MsgBoxStyle.OkOnly, 10, Nothing)
                 End
             End If
             App.MenuNavigation.MenuNavigator.UpdateMenuVisibility()
@@ -546,7 +546,7 @@ Module StartupModule
         If SilentMode = False Then
             ' The startup page is loaded only when StartupTimer is not running. The main window is
             ' enabled in interactive mode either way.
-            If ApplicationContext.ConfigLocations.StartupTimer.Enabled = False Then
+            If ApplicationContext.ConfigLocations.tmrStartup.Enabled = False Then
                 SendDebugMessage(5, "Mem 21")
                 Call JalriRia.MainFormController.LoadStartupPage()
                 SendDebugMessage(5, "Mem 22")
@@ -560,13 +560,13 @@ Module StartupModule
                 End If
                 SendDebugMessage(5, "Mem 24")
             End If
-            My.Forms.frmMDI.Enabled = True
+            frmMDI.Enabled = True
             SendDebugMessage(5, "Mem 25")
         Else
             ' In silent mode the timer is started only outside device mode. RunStartup clears
             ' _isDeviceMode at its start.
             If JalriRia.MainFormController._isDeviceMode = False Then
-                ApplicationContext.ConfigLocations.StartupTimer.Enabled = True
+                ApplicationContext.ConfigLocations.tmrStartup.Enabled = True
             End If
         End If
         SendDebugMessage(5, "Mem 30")

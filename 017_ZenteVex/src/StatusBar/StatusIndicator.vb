@@ -16,14 +16,14 @@ Module StatusIndicator
             If Not Globals.GlobalData.Devices(0).ECTCommObj Is Nothing Then
                 sIpA = Globals.GlobalData.Devices(0).ECTCommObj.Server_IP
             End If
-            My.Forms.frmMDI.StatusBar.Items(1).Text = "IP: " & Trim(sIpA)
-            My.Forms.frmMDI.StatusBar.Items(1).Visible = True
-            My.Forms.frmMDI.StatusBar.Items(3).Visible = False
-            My.Forms.frmMDI.StatusBar.Items(4).Visible = False
+            frmMDI.StatusBar.Items(1).Text = "IP: " & Trim(sIpA)
+            frmMDI.StatusBar.Items(1).Visible = True
+            frmMDI.StatusBar.Items(3).Visible = False
+            frmMDI.StatusBar.Items(4).Visible = False
         Else
-            My.Forms.frmMDI.StatusBar.Items(1).Visible = False
-            My.Forms.frmMDI.StatusBar.Items(3).Visible = False
-            My.Forms.frmMDI.StatusBar.Items(4).Visible = False
+            frmMDI.StatusBar.Items(1).Visible = False
+            frmMDI.StatusBar.Items(3).Visible = False
+            frmMDI.StatusBar.Items(4).Visible = False
         End If
 
     End Sub

@@ -11,8 +11,8 @@ Module StatusBarUpdater
 
             IP = ""
             ' With no comm object, the status bar shows "IP: " with no address.
-            If Not PriteVia.StartupModule.DeviceList(0).ECTCommObj Is Nothing Then
-                IP = PriteVia.StartupModule.DeviceList(0).ECTCommObj.Server_IP
+            If Not PriteVia.StartupModule.ServerNodes(0).ECTCommObj Is Nothing Then
+                IP = PriteVia.StartupModule.ServerNodes(0).ECTCommObj.Server_IP
             End If
 
 

@@ -67,7 +67,7 @@ Partial Public Class frmCRPManager
         Select Case "." & UCase(GetFileExtWithoutDot(CStr(ListaBin.Rows(index).Cells(1).Value)))
             Case "." & "HDP"
                 Dim localfile(0), realorgfile(0) As String
-                If Not CrpFileManager.From_bin_2_file(AppForms.AppContext.MainFormContainer.frmMDI, MessageBoxHelper.GetTreePath(TreeDirectoryControl) & "\" & ListaBin.Rows(index).Cells(1).Value.ToString, localfile, realorgfile, GetTemporaryDirectory()) Then
+                If Not Packaging.PackageFile.ReadPackage(AppForms.AppContext.MainFormContainer.frmMDI, CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl) & "\" & ListaBin.Rows(index).Cells(1).Value.ToString, localfile, realorgfile, GetTemporaryDirectory()) Then
                     Exit Select
                 End If
                 ' realorgfile(j) is passed as the path and localfile(j) as the device name.
@@ -78,7 +78,7 @@ Partial Public Class frmCRPManager
                 Next
             Case "." & "CRP"
                 Dim localfile(0), realorgfile(0) As String
-                If Not CrpFileManager.From_bin_2_file(AppForms.AppContext.MainFormContainer.frmMDI, MessageBoxHelper.GetTreePath(TreeDirectoryControl) & "\" & ListaBin.Rows(index).Cells(1).Value.ToString, localfile, realorgfile, GetTemporaryDirectory()) Then
+                If Not Packaging.PackageFile.ReadPackage(AppForms.AppContext.MainFormContainer.frmMDI, CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl) & "\" & ListaBin.Rows(index).Cells(1).Value.ToString, localfile, realorgfile, GetTemporaryDirectory()) Then
                     Exit Select
                 End If
                 For j = 0 To UBound(realorgfile)
@@ -92,10 +92,10 @@ Partial Public Class frmCRPManager
                     Call AddCRPfile(realorgfile(j), devicename)
                 Next
             Case "." & "CPT", "." & "HDR"
-                Dim fullpathid As String = MessageBoxHelper.GetTreePath(TreeDirectoryControl) & "\" & ListaBin.Rows(index).Cells(1).Value.ToString
+                Dim fullpathid As String = CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl) & "\" & ListaBin.Rows(index).Cells(1).Value.ToString
                 Call AddCRPfile(fullpathid, "")
             Case Else
-                Dim fullpathid As String = MessageBoxHelper.GetTreePath(TreeDirectoryControl) & "\" & ListaBin.Rows(index).Cells(1).Value.ToString
+                Dim fullpathid As String = CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl) & "\" & ListaBin.Rows(index).Cells(1).Value.ToString
 
                 ' A raw calibration is added only when the selected device has no children. For a
                 ' parent device nothing is added, and no message is shown.
@@ -113,7 +113,7 @@ Partial Public Class frmCRPManager
                     ' ELF-oriented devices get "." plus the ELFName appended to the device key,
                     ' unless it is already there. For example, "DEV" with ELFName "APP" becomes
                     ' "DEV.APP", and "DEV.APP" stays unchanged.
-                    If StartupModule.MAIN_ECTCommObj(0).ECTCommObj.DevIDVAR(Codice_device).ElfOriented Then
+                    If StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(Codice_device).ElfOriented Then
                         If Devices_currentdevice_INDEX >= 0 Then
                             Dim Elfname As String = "." & Trim(CStr(StartupModule.SharedData.DevicesDataSet.Tables("Devices").Rows(Devices_currentdevice_INDEX)("ELFName")))
                             If Not real_deviceid_string.EndsWith(Elfname) Then
@@ -136,7 +136,7 @@ Partial Public Class frmCRPManager
     ''' </summary>
     Private Sub clearlist_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles clearlist.Click
         ListaCrp.Rows.Clear()
-        CrpFileManager.FileSelectedType = 0
+        Packaging.PackageFile.SequenceNumber = 0
         Call gestione_bottoni()
     End Sub
 
@@ -180,31 +180,31 @@ Partial Public Class frmCRPManager
             InStr(i) = CStr(ListaCrp.Rows(i).Cells(0).Value)
         Next
 
-        Dim orgfilename As String = MessageBoxHelper.GetTreePath(TreeDirectoryControl)
+        Dim orgfilename As String = CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl)
 
         ' CPT lists (type 2) are saved as CRP. HDR lists, and the empty type, are saved as HDP.
-        Select Case CrpFileManager.FileSelectedType
+        Select Case Packaging.PackageFile.SequenceNumber
             Case 2
                 OutStr = "CRP"
             Case Else
                 OutStr = "HDP"
         End Select
 
-        If SalvaFile(AppForms.AppContext.MainFormContainer.frmMDI, defaultFile, DialogTexts.LINGUAxx("SAVE_LISTTOFILECRP_TITLE", "STANDARD_SAVE"), "", OutStr, "", orgfilename, False) Then
+        If SalvaFile(AppForms.AppContext.MainFormContainer.frmMDI, defaultFile, DialogTexts.GetText("SAVE_LISTTOFILECRP_TITLE", "STANDARD_SAVE"), "", OutStr, "", orgfilename, False) Then
             If IO.File.Exists(defaultFile) Then
                 ' Overwriting an existing file needs an explicit Yes. No is the default button,
                 ' and any other answer aborts the save.
-                If MessageBoxHelper.MsgBoxAnswer(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.LanguageFile, DialogTexts.MessageFile, StartupModule.LanguageCode, _
+                If CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, _
                         MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 25, {defaultFile}) <> MsgBoxResult.Yes Then
                     Exit Sub
                 End If
             End If
-            CrpFileManager.SaveCrp(task_column, InStr, defaultFile)
+            Packaging.PackageFile.WritePackage(task_column, InStr, defaultFile)
 
             ' Reloads the folder so the saved package appears in the file list.
-            Call LoadChangeBin(MessageBoxHelper.GetTreePath(TreeDirectoryControl))
+            Call LoadChangeBin(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl))
 
-            MessageBoxHelper.MsgBoxAnswer(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.LanguageFile, DialogTexts.MessageFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 220, {defaultFile})
+            CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 220, {defaultFile})
 
         End If
 
@@ -270,7 +270,7 @@ Partial Public Class frmCRPManager
                 Case "." & "HDP"
                     ReDim localfile(0)
                     ReDim realorgfile(0)
-                    If CrpFileManager.From_bin_2_file(AppForms.AppContext.MainFormContainer.frmMDI, MessageBoxHelper.GetTreePath(TreeDirectoryControl) & "\" & CStr(ListaBin.Rows(index).Cells(1).Value), localfile, realorgfile, GetTemporaryDirectory()) Then
+                    If Packaging.PackageFile.ReadPackage(AppForms.AppContext.MainFormContainer.frmMDI, CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl) & "\" & CStr(ListaBin.Rows(index).Cells(1).Value), localfile, realorgfile, GetTemporaryDirectory()) Then
                         ' One row is added per entry, so row j lines up with entry j. For example,
                         ' UBound 2 adds 3 rows. This relies on InfoFile having been cleared above.
                         InfoFile.Rows.Add(UBound(realorgfile) + 1)
@@ -284,7 +284,7 @@ Partial Public Class frmCRPManager
                 Case "." & "CRP"
                     ReDim localfile(0)
                     ReDim realorgfile(0)
-                    If CrpFileManager.From_bin_2_file(AppForms.AppContext.MainFormContainer.frmMDI, MessageBoxHelper.GetTreePath(TreeDirectoryControl) & "\" & CStr(ListaBin.Rows(index).Cells(1).Value), localfile, realorgfile, GetTemporaryDirectory()) Then
+                    If Packaging.PackageFile.ReadPackage(AppForms.AppContext.MainFormContainer.frmMDI, CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl) & "\" & CStr(ListaBin.Rows(index).Cells(1).Value), localfile, realorgfile, GetTemporaryDirectory()) Then
                         InfoFile.Rows.Add(UBound(realorgfile) + 1)
 
                         For j As Integer = 0 To UBound(realorgfile)
@@ -299,12 +299,12 @@ Partial Public Class frmCRPManager
                     InfoFile.Rows.Add(1)
 
                     InfoFile.Rows(0).Cells(0).Value = ListaBin.Rows(index).Cells(1).Value
-                    InfoFile.Rows(0).Cells(2).Value = IO.Path.Combine(MessageBoxHelper.GetTreePath(TreeDirectoryControl), CStr(ListaBin.Rows(index).Cells(1).Value))
+                    InfoFile.Rows(0).Cells(2).Value = IO.Path.Combine(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl), CStr(ListaBin.Rows(index).Cells(1).Value))
 
                     Dim Devices_currentdevice_INDEX As Integer = CInt(ListaDevice.SelectedRows(0).Cells("DeviceIndexColumn").Value)
                     Dim currentdevice_name As String = Trim(CStr(StartupModule.SharedData.DevicesDataSet.Tables("Devices").Rows(Devices_currentdevice_INDEX)("DeviceName")))
 
-                    If StartupModule.MAIN_ECTCommObj(0).ECTCommObj.DevIDVAR(Codice_device).ElfOriented Then
+                    If StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(Codice_device).ElfOriented Then
                         currentdevice_name &= "." & Trim(CStr(StartupModule.SharedData.DevicesDataSet.Tables("Devices").Rows(Devices_currentdevice_INDEX)("ELFName")))
                     End If
 
@@ -355,8 +355,8 @@ Partial Public Class frmCRPManager
 
         Select Case "." & UCase(GetFileExtWithoutDot(localfile))
             Case "." & "HDR"
-                If CrpFileManager.FileSelectedType = 0 Then CrpFileManager.FileSelectedType = 1
-                If CrpFileManager.FileSelectedType = 1 Then
+                If Packaging.PackageFile.SequenceNumber = 0 Then Packaging.PackageFile.SequenceNumber = 1
+                If Packaging.PackageFile.SequenceNumber = 1 Then
                     ' A matching row is overwritten, and its path and MD5 are recomputed. The user
                     ' is told the file was replaced, not added.
                     Dim ind As Integer = FindRowListCRP(realorgfile, localfile)
@@ -371,14 +371,14 @@ Partial Public Class frmCRPManager
                     ListaCrp.Rows(ind).Cells(1).Value = GetFileAndExt(localfile)
                     ' The MD5 is taken when the file is added and kept in hidden column 3. Later
                     ' changes to the file on disk are not reflected.
-                    ListaCrp.Rows(ind).Cells(3).Value = MessageBoxHelper.Get_MD5_Checksum_for_file(localfile)
+                    ListaCrp.Rows(ind).Cells(3).Value = CalneZa.MessageModule.MessageBoxHelper.Get_MD5_Checksum_for_file(localfile)
                 Else
-                    MessageBoxHelper.MsgBoxAnswer(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.LanguageFile, DialogTexts.MessageFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 170, Nothing)
+                    CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 170, Nothing)
                 End If
 
             Case "." & "CPT"
-                If CrpFileManager.FileSelectedType = 0 Then CrpFileManager.FileSelectedType = 2
-                If CrpFileManager.FileSelectedType = 2 Then
+                If Packaging.PackageFile.SequenceNumber = 0 Then Packaging.PackageFile.SequenceNumber = 2
+                If Packaging.PackageFile.SequenceNumber = 2 Then
                     Dim ind As Integer = FindRowListCRP(realorgfile, localfile)
                     If ind < 0 Then
                         ind = ListaCrp.Rows.Add(1)
@@ -389,9 +389,9 @@ Partial Public Class frmCRPManager
                     ListaCrp.Rows(ind).Cells(2).Value = realorgfile
                     ListaCrp.Rows(ind).Cells(0).Value = localfile
                     ListaCrp.Rows(ind).Cells(1).Value = GetFileAndExt(localfile)
-                    ListaCrp.Rows(ind).Cells(3).Value = MessageBoxHelper.Get_MD5_Checksum_for_file(localfile)
+                    ListaCrp.Rows(ind).Cells(3).Value = CalneZa.MessageModule.MessageBoxHelper.Get_MD5_Checksum_for_file(localfile)
                 Else
-                    MessageBoxHelper.MsgBoxAnswer(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.LanguageFile, DialogTexts.MessageFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 170, Nothing)
+                    CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 170, Nothing)
                 End If
 
             Case Else
@@ -423,7 +423,7 @@ Partial Public Class frmCRPManager
                     tmpfilename = GetTemporaryDirectory() & "\tmp.bin"
                     SostituisciStringa(tmpfilename, "\\", "\")
                     If Not ECTCalibrationMethods.ConvertiTabellaInBinarioBase0(localfile, tmpfilename) Then
-                        MessageBoxHelper.MsgBoxAnswer(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.LanguageFile, DialogTexts.MessageFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 219, Nothing)
+                        CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 219, Nothing)
                         Exit Sub
                     End If
                 Else
@@ -454,13 +454,13 @@ Partial Public Class frmCRPManager
                 Dim completefilename As String = tmpdir & "\" & pure_filename_orig_file & "_" & filesuffix & ".xxx"
 
                 Dim FilenameArray = New List(Of String)
-                If ConfigLocations.MemoryManager.Salva_NK(AppForms.AppContext.MainFormContainer.frmMDI, False, 0, MemoryMap_ds, _
+                If ConfigLocations.ProgramManager.Salva_NK(AppForms.AppContext.MainFormContainer.frmMDI, False, 0, MemoryMap_ds, _
                                 Is_simulation, mNodoDevicePercorso, tmpfilename, path_orig_file, pure_filename_orig_file, filesuffix, "", completefilename, FileCreated, FilenameArray, True, binary_datalocation_for_rld, formato_binary_code, targetcalibrationsselected_index, CInt(StartupModule.CrpOutputEnabled), False) Then
 
                     Select Case "." & UCase(GetFileExtWithoutDot(completefilename))
                         Case "." & "HDR"
-                            If CrpFileManager.FileSelectedType = 0 Then CrpFileManager.FileSelectedType = 1
-                            If CrpFileManager.FileSelectedType = 1 Then
+                            If Packaging.PackageFile.SequenceNumber = 0 Then Packaging.PackageFile.SequenceNumber = 1
+                            If Packaging.PackageFile.SequenceNumber = 1 Then
                                 Dim ind As Integer = FindRowListCRP(realorgfile, completefilename)
                                 If ind < 0 Then
                                     ind = ListaCrp.Rows.Add(1)
@@ -471,14 +471,14 @@ Partial Public Class frmCRPManager
                                 ListaCrp.Rows(ind).Cells(2).Value = realorgfile
                                 ListaCrp.Rows(ind).Cells(0).Value = completefilename
                                 ListaCrp.Rows(ind).Cells(1).Value = GetFileAndExt(completefilename)
-                                ListaCrp.Rows(ind).Cells(3).Value = MessageBoxHelper.Get_MD5_Checksum_for_file(completefilename)
+                                ListaCrp.Rows(ind).Cells(3).Value = CalneZa.MessageModule.MessageBoxHelper.Get_MD5_Checksum_for_file(completefilename)
                             Else
-                                MessageBoxHelper.MsgBoxAnswer(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.LanguageFile, DialogTexts.MessageFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 170, Nothing)
+                                CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 170, Nothing)
                             End If
 
                         Case "." & "CPT"
-                            If CrpFileManager.FileSelectedType = 0 Then CrpFileManager.FileSelectedType = 2
-                            If CrpFileManager.FileSelectedType = 2 Then
+                            If Packaging.PackageFile.SequenceNumber = 0 Then Packaging.PackageFile.SequenceNumber = 2
+                            If Packaging.PackageFile.SequenceNumber = 2 Then
 
                                 Dim ind As Integer
                                 ' Same rule as for CRP contents. Without device names, CPT files
@@ -504,9 +504,9 @@ Partial Public Class frmCRPManager
 
                                 ListaCrp.Rows(ind).Cells(0).Value = completefilename
                                 ListaCrp.Rows(ind).Cells(1).Value = GetFileAndExt(completefilename)
-                                ListaCrp.Rows(ind).Cells(3).Value = MessageBoxHelper.Get_MD5_Checksum_for_file(completefilename)
+                                ListaCrp.Rows(ind).Cells(3).Value = CalneZa.MessageModule.MessageBoxHelper.Get_MD5_Checksum_for_file(completefilename)
                             Else
-                                MessageBoxHelper.MsgBoxAnswer(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.LanguageFile, DialogTexts.MessageFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 170, Nothing)
+                                CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 170, Nothing)
                             End If
                     End Select
 
@@ -689,7 +689,7 @@ Partial Public Class frmCRPManager
                 b_SkipConversion = False
                 Exit Sub
             End If
-            ConfigLocations.SaveSelectedDevice(CallerName, "Device", real_file_fullpath, StartupModule.SharedData.GetIdUnicoDaRiga(deviceindex))
+            ConfigLocations.ResetCallbackMenuBack(CallerName, "Device", real_file_fullpath, StartupModule.SharedData.GetIdUnicoDaRiga(deviceindex))
             carica_settaggi_device(real_file_fullpath, deviceindex)
         Next
         If MemoryMap_ds IsNot Nothing Then MemoryMap_ds.Dispose()
@@ -707,7 +707,7 @@ Partial Public Class frmCRPManager
         Dim MyFolderitem As String = ""
 
         Layout_InfoFile_TargetCalibration.RowStyles(1).Height = 0
-        Carico_lingua_form(DialogTexts.LanguageFile, StartupModule.LanguageCode, Me, Me.Name, False)
+        Carico_lingua_form(DialogTexts.AppMenuFile, StartupModule.LanguageCode, Me, Me.Name, False)
         AppForms.AppContext.MainFormContainer.frmMDI.Title.Text = DeviceGridHelper.GetLocalizedMenuText("frmMainMenu", "HDRCRPmenu", Nothing)
         BusyIndicator.Stop()
 
@@ -748,8 +748,8 @@ Partial Public Class frmCRPManager
         InfoFile.ColumnHeadersVisible = True
         InfoFile.Rows.Clear()
 
-        CrpFileManager.FileSelectedType = 0
-        ConfigLocations.MemoryManager.LastSerialNumberStart = 0
+        Packaging.PackageFile.SequenceNumber = 0
+        ConfigLocations.ProgramManager.LastSerialNumberStart = 0
 
         ' The selection and address handlers do nothing while their control is disabled. Disabling
         ' them here keeps the device load from triggering reloads. They are enabled again near the
@@ -783,17 +783,17 @@ Partial Public Class frmCRPManager
 
         Dim turnOn As List(Of String)
 
-        If StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.iDirNumber, CallerName, "Directory", False) <> "" Then
-            MyFolderitem = StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.iDirNumber, CallerName, "Directory", False)
-            If StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.iDirNumber, CallerName, "DirectoryH", False) <> "" Then
-                turnOn = ConnectionManager.StringaInArray(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.iDirNumber, CallerName, "DirectoryH", False), "")
-                ConnectionManager.loaddirectory(indirizzo, turnOn)
+        If StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, CallerName, "Directory", False) <> "" Then
+            MyFolderitem = StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, CallerName, "Directory", False)
+            If StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, CallerName, "DirectoryH", False) <> "" Then
+                turnOn = ConnectionManager.StringaToStringList(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, CallerName, "DirectoryH", False), "")
+                ConnectionManager.FillPathHistory(indirizzo, turnOn)
             End If
         End If
 
         ProgrammingConstants.SelectDeviceRow(ListaDevice, CallerName, "Device")
-        If ConfigLocations.ListaDeviceRowscount(ListaDevice) = 0 Then
-            MessageBoxHelper.MsgBoxAnswer(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.LanguageFile, DialogTexts.MessageFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 99, Nothing)
+        If ConfigLocations.CountRows(ListaDevice) = 0 Then
+            CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 99, Nothing)
             Call aggiorna_pathdevice_and_carica_chiavi_device()
             Exit Sub
         End If
@@ -827,10 +827,10 @@ Partial Public Class frmCRPManager
             If Len(MyFolderitem) > 2 Then
                 Try
                     If Directory.Exists(MyFolderitem) Then
-                        MessageBoxHelper.actionUnc(TreeDirectoryControl, MyFolderitem)
+                        CalneZa.MessageModule.MessageBoxHelper.SelectPath(TreeDirectoryControl, MyFolderitem)
                         indirizzo.Text = MyFolderitem
                     Else
-                        MessageBoxHelper.actionUnc(TreeDirectoryControl, "c:\")
+                        CalneZa.MessageModule.MessageBoxHelper.SelectPath(TreeDirectoryControl, "c:\")
                         indirizzo.Text = "c:\"
                         MyFolderitem = indirizzo.Text
                     End If
@@ -845,18 +845,18 @@ Partial Public Class frmCRPManager
 
         Call aggiorna_pathdevice_and_carica_chiavi_device()
 
-        LoadChangeBin(MessageBoxHelper.GetTreePath(TreeDirectoryControl))
+        LoadChangeBin(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl))
 
-        Dim BinStr As String = Trim(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.iDirNumber, CallerName, "ListaBinSelectedName", False))
+        Dim BinStr As String = Trim(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, CallerName, "ListaBinSelectedName", False))
 
         If BinStr <> "" Then
             Dim findrow As Integer
             ' Restores the last file by name in column 1. If it is not found, row 0 is chosen, but
             ' only when there is more than one row. Tag then holds the file name.
-            If MessageBoxHelper.mLoadGrid(ListaBin, BinStr, 1, findrow) Then
+            If CalneZa.MessageModule.MessageBoxHelper.SelectRowByValue(ListaBin, BinStr, 1, findrow) Then
                 ListaBin.CurrentCell = ListaBin.Rows(findrow).Cells(1)
                 ListaBin.Tag = BinStr
-                MessageBoxHelper.SelectGrid(ListaBin, BinStr, 1, findrow)
+                CalneZa.MessageModule.MessageBoxHelper.SelectRowByValue(ListaBin, BinStr, 1, findrow)
             Else
                 If ListaBin.Rows.Count > 1 Then
                     findrow = 0
@@ -960,7 +960,7 @@ Partial Public Class frmCRPManager
         End If
 
         Call gestione_bottoni()
-        Call LoadChangeBin(MessageBoxHelper.GetTreePath(TreeDirectoryControl))
+        Call LoadChangeBin(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl))
 
     End Sub
 
@@ -1003,13 +1003,13 @@ Partial Public Class frmCRPManager
 
             Dim s As String = indirizzo.Text
 
-            StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.iDirNumber, CallerName, "Directory", s, False, False)
+            StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, CallerName, "Directory", s, False, False)
 
-            Dim ff As List(Of String) = ConnectionManager.StringaInArray(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.iDirNumber, CallerName, "DirectoryH", False), s)
-            Dim f As String = ConnectionManager.ConvertArrayToString(ff)
+            Dim ff As List(Of String) = ConnectionManager.StringaToStringList(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, CallerName, "DirectoryH", False), s)
+            Dim f As String = ConnectionManager.JoinPathHistory(ff)
 
-            StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.iDirNumber, CallerName, "DirectoryH", f, False, False)
-            ConnectionManager.loaddirectory(indirizzo, ff)
+            StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, CallerName, "DirectoryH", f, False, False)
+            ConnectionManager.FillPathHistory(indirizzo, ff)
 
 
             If ListaDevice.Rows.Count > 0 Then
@@ -1055,7 +1055,7 @@ Partial Public Class frmCRPManager
                     Dim currentNodeName As String
                     currentNodeName = CStr(ListaBin.Tag)
 
-                    StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.iDirNumber, CallerName, "ListaBin", currentNodeName, False, False)
+                    StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, CallerName, "ListaBin", currentNodeName, False, False)
                 End If
                 index = CInt(Val(ListaBin.Tag))
                 If index < ListaBin.Rows.Count Then
@@ -1185,8 +1185,8 @@ Partial Public Class frmCRPManager
         If indirizzo.Enabled = True Then
             If e.KeyCode = Windows.Forms.Keys.Enter Then
                 If Directory.Exists(indirizzo.Text) Then
-                    If MessageBoxHelper.actionUnc(TreeDirectoryControl, indirizzo.Text) Then
-                        ChangeDirectory(MessageBoxHelper.GetTreePath(TreeDirectoryControl))
+                    If CalneZa.MessageModule.MessageBoxHelper.SelectPath(TreeDirectoryControl, indirizzo.Text) Then
+                        ChangeDirectory(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl))
                     End If
                 End If
                 validazione_indirizzo()
@@ -1200,8 +1200,8 @@ Partial Public Class frmCRPManager
     Private Sub indirizzo_LostFocus1(ByVal sender As Object, ByVal e As System.EventArgs) Handles indirizzo.LostFocus
 
         If indirizzo.Enabled = True Then
-            If indirizzo.Text.ToUpper <> MessageBoxHelper.GetTreePath(TreeDirectoryControl).ToUpper Then
-                indirizzo.Text = MessageBoxHelper.GetTreePath(TreeDirectoryControl)
+            If indirizzo.Text.ToUpper <> CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl).ToUpper Then
+                indirizzo.Text = CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl)
 
                 validazione_indirizzo()
             End If
@@ -1221,7 +1221,7 @@ Partial Public Class frmCRPManager
     ''' the box red.
     ''' </summary>
     Public Function validazione_indirizzo() As Boolean
-        If indirizzo.Text.ToUpper = MessageBoxHelper.GetTreePath(TreeDirectoryControl).ToUpper Then
+        If indirizzo.Text.ToUpper = CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl).ToUpper Then
             indirizzo.BackColor = System.Drawing.Color.White
             AppForms.AppContext.MainFormContainer.frmMDI.GetFileWatcher().EnableRaisingEvents = False
             AppForms.AppContext.MainFormContainer.frmMDI.GetFileWatcher().Path = indirizzo.Text.ToUpper
@@ -1251,7 +1251,7 @@ Partial Public Class frmCRPManager
 
         ' Inizializzazioni aggiunte dopo la chiamata a InitializeComponent()
 
-        MessageBoxHelper.InitializeDoNotAddMappableDrivesToSuperGrid(TreeDirectoryControl)
+        CalneZa.MessageModule.MessageBoxHelper.InitializeDirectoryTree(TreeDirectoryControl)
 
         ListaDevice.RowTemplate.Height = StartupModule.WriteRetryCount
         ListaBin.RowTemplate.Height = StartupModule.WriteRetryCount
@@ -1270,11 +1270,11 @@ Partial Public Class frmCRPManager
     End Sub
 
     Private Sub TreeDirectoryControl_BeforeExpand(ByVal sender As Object, ByVal e As DevComponents.DotNetBar.SuperGrid.GridBeforeExpandEventArgs) Handles TreeDirectoryControl.BeforeExpand
-        MessageBoxHelper.actionBeforeExpand(sender, e)
+        CalneZa.MessageModule.MessageBoxHelper.HandleBeforeExpand(sender, e)
     End Sub
 
     Private Sub TreeDirectoryControl_CellActivated(ByVal sender As Object, ByVal e As DevComponents.DotNetBar.SuperGrid.GridCellActivatedEventArgs) Handles TreeDirectoryControl.CellActivated
-        ChangeDirectory(MessageBoxHelper.GetTreePath(TreeDirectoryControl))
+        ChangeDirectory(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl))
     End Sub
 
     ''' <summary>
@@ -1292,7 +1292,7 @@ Partial Public Class frmCRPManager
         LoadChangeBin(index)
         Call gestione_bottoni()
 
-        MessageBoxHelper.actionActivationCellSuperGrid(TreeDirectoryControl)
+        CalneZa.MessageModule.MessageBoxHelper.actionActivationCellSuperGrid(TreeDirectoryControl)
         TreeDirectoryControl.Enabled = True
         Try
 
@@ -1306,7 +1306,7 @@ Partial Public Class frmCRPManager
     End Sub
 
     Private Sub TreeDirectoryControl_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TreeDirectoryControl.KeyDown
-        MessageBoxHelper.actionKeyDownSuperGrid(sender, e)
+        CalneZa.MessageModule.MessageBoxHelper.HandleTreeKeyDown(sender, e)
     End Sub
 
     ''' <summary>
@@ -1314,7 +1314,7 @@ Partial Public Class frmCRPManager
     ''' </summary>
     Private Sub TreeDirectoryControl_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TreeDirectoryControl.VisibleChanged
         If TreeDirectoryControl.Visible Then
-            MessageBoxHelper.actionUnc(TreeDirectoryControl, indirizzo.Text)
+            CalneZa.MessageModule.MessageBoxHelper.SelectPath(TreeDirectoryControl, indirizzo.Text)
         End If
 
     End Sub
@@ -1331,8 +1331,8 @@ Partial Public Class frmCRPManager
             End If
             Dim s As String = CStr(combo.Items(combo.SelectedIndex))
             If Directory.Exists(s) Then
-                If MessageBoxHelper.actionUnc(TreeDirectoryControl, s) Then
-                    ChangeDirectory(MessageBoxHelper.GetTreePath(TreeDirectoryControl))
+                If CalneZa.MessageModule.MessageBoxHelper.SelectPath(TreeDirectoryControl, s) Then
+                    ChangeDirectory(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl))
                 End If
             End If
             validazione_indirizzo()

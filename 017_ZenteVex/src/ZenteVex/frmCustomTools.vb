@@ -36,7 +36,7 @@ Partial Public Class frmCustomTools
         FullDevicePath = EFIDbModule.Trasforma_CallerName(id_menu)
 
         ImpostaFrmCustomTools()
-        Carico_lingua_form(DialogTexts.CurrentEnvironmentCodeMenu, StartupModule.LanguageCode, Me, Me.Name, False)
+        Carico_lingua_form(DialogTexts.AppMenuFile, StartupModule.LanguageCode, Me, Me.Name, False)
 
         AppForms.AppContext.MainFormContainer.frmMDI.Title.Text = DeviceGridHelper.GetLocalizedMenuText("frmMainMenu", id_menu, Nothing)
 
@@ -58,7 +58,7 @@ Partial Public Class frmCustomTools
             Dim DeviceIndex As Integer = StartupModule.SharedData.GetDevice_Index(DeviceMainFullPath)
 
             ' The stored device is what SelectRowByValue selects again on the next load.
-            ConfigLocations.SetDeviceIndex(FullDevicePath, "Device", DeviceMainFullPath, DeviceIndex)
+            ConfigLocations.ResetCallbackMenuBack(FullDevicePath, "Device", DeviceMainFullPath, DeviceIndex)
         End If
 
         ListaDevice.Enabled = False
@@ -205,7 +205,7 @@ Partial Public Class frmCustomTools
             Dim DeviceMultiDeviceFullPath As String = StartupModule.SharedData.GetDeviceFileFullPathWithMultiDeviceIDIFRequired(ListaDevice, currentRow)
             ' The selection is stored before the tool starts, using the path with its multi-device
             ' ID.
-            ConfigLocations.SetDeviceIndex(FullDevicePath, "Device", DeviceMultiDeviceFullPath, DeviceIndex)
+            ConfigLocations.ResetCallbackMenuBack(FullDevicePath, "Device", DeviceMultiDeviceFullPath, DeviceIndex)
 
             ' The panel, the main bar and the timer stay off until ExecProcess returns.
             Me.Enabled = False
@@ -385,7 +385,7 @@ Partial Public Class frmCustomTools
         ' by that code are ignored here instead of starting a second refresh.
         If Not ListaDevice.Enabled Then Exit Sub
         AggiornaSettaggiDevicefrmCustomTools()
-        ConnectionManager.SortDataGridView(ListaDevice)
+        ConnectionManager.GenericControlEnableColumnListWithSortButton(ListaDevice)
     End Sub
 #End Region
 

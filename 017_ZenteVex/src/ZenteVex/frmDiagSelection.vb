@@ -129,7 +129,7 @@ Public Class frmDiagSelection
         Me.id_menu = EFIDbModule.Trasforma_CallerName(id_menu)
 
 
-        EvneZa.Carico_lingua_form(MessageTexts.DialogTexts.NomeDb_conString_StringaLingua, StartupModule.LanguageCode, Me, Me.Name, False)
+        EvneZa.Carico_lingua_form(MessageTexts.DialogTexts.AppMenuFile, StartupModule.LanguageCode, Me, Me.Name, False)
 
         AppForms.AppContext.MainFormContainer.frmMDI.Title.Text = DeviceGridUtilities.DeviceGridHelper.GetLocalizedMenuText("frmMainMenu", id_menu, Nothing)
 
@@ -143,8 +143,8 @@ Public Class frmDiagSelection
         MFIO.Enabled = False
         DActionsGrid.Enabled = False
 
-        If ApplicationContext.ConfigLocations.GetDisplayedRowCount(ListaDevice) = 0 Then
-            ControlHelper.MessageBoxHelper.WarningMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.NomeDb_conString_StringaLingua, MessageTexts.DialogTexts.CodModuloSoftware_1, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 99, Nothing)
+        If ApplicationContext.ConfigLocations.CountRows(ListaDevice) = 0 Then
+            CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 99, Nothing)
         End If
 
         'carico memorizzazione testatine colonne, color etc...
@@ -196,11 +196,11 @@ Public Class frmDiagSelection
         ' with nothing selected leaves no saved device.
         DeviceProgramming.ProgrammingConstants.ClearSettings(id_menu, "Device")
 
-        If ApplicationContext.ConfigLocations.GetDisplayedRowCount(Me.ListaDevice) > 0 And Me.ListaDevice.SelectedRows.Count > 0 Then
+        If ApplicationContext.ConfigLocations.CountRows(Me.ListaDevice) > 0 And Me.ListaDevice.SelectedRows.Count > 0 Then
             Dim RigaSelezionataSuGrid As Integer = ListaDevice.SelectedRows.Item(0).Index
             Dim DeviceIndex As Integer = Me.ListaDevice.Rows(RigaSelezionataSuGrid).Cells("DeviceIndexColumn").Value
             Dim DeviceFileFullPath As String = StartupModule.SharedData.GetDeviceFileFullPathWithMultiDeviceIDIFRequired(ListaDevice, RigaSelezionataSuGrid)
-            ApplicationContext.ConfigLocations.memorizza_settaggi_diag(id_menu, "Device", DeviceFileFullPath, StartupModule.SharedData.GetIdUnicoDaRiga(DeviceIndex))
+            ApplicationContext.ConfigLocations.ResetCallbackMenuBack(id_menu, "Device", DeviceFileFullPath, StartupModule.SharedData.GetIdUnicoDaRiga(DeviceIndex))
         End If
 
         ListaDevice.Enabled = False
@@ -631,22 +631,22 @@ Public Class frmDiagSelection
 
                 DeviceSelection.DevicePropertyLoader.LoadDeviceProperties(dmem, DeviceNameWasStillInXMLLogicName, ReportDevice, CommunicationErrorMessage)
 
-                Dim VersioneCp As String = StartupModule.DeviceCommunications(0).ECTCommObj.DevIDVAR(ReportDevice).CpVersion
+                Dim VersioneCp As String = StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(ReportDevice).CpVersion
                 Objx.DbMisBasePuro_set(ReportDevice)
 
                 Objx.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.AddressMicroWareUser
                 Objx.VarAddressAndSize.VarSource.StaticTableIndex = TabDiagOutRows(0)("DiagTimesST")
 
-                StartupModule.DeviceCommunications(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(JalriRia.MainFormController._isDeviceMode, Objx)
+                StartupModule.ServerNodes(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(JalriRia.MainFormController._isDeviceMode, Objx)
 
                 If Not Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).IsOK Then
-                    StartupModule.DeviceCommunications(0).ECTCommObj.MessaggioProblemaComunicazione(ReportDevice, MessageTexts.DialogTexts.CodModuloSoftware_1, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CodModuloSoftware_1, "CommunicationErrorMessages", "DETAILED_ERROR_DiagTimes_Address", StartupModule.LanguageCode, Nothing), False)
+                    StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(ReportDevice, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_DiagTimes_Address", StartupModule.LanguageCode, Nothing), False)
                 Else
                     ' First of four chained writes: repeat count, off time, on time, then the
                     ' command. Each write sits in the Else of the previous address check. A failed
                     ' address lookup skips every later write, so the command is only sent after
                     ' all three timing values have gone out.
-                    StartupModule.DeviceCommunications(0).ECTCommObj.WriteCAN_numero_versioni(ReportDevice, Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).ReadOnlyAddressValue, DiagINTERVALTimes, Objx.VarAddressAndSize.VarSource.VariableDesignedSize(JalriRia.MainFormController._isDeviceMode), StartupModule.DeviceCommunications(0).ECTCommObj.DevIDVAR(ReportDevice).LSBMSB)
+                    StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(ReportDevice, Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).ReadOnlyAddressValue, DiagINTERVALTimes, Objx.VarAddressAndSize.VarSource.VariableDesignedSize(JalriRia.MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(ReportDevice).LSBMSB)
                     ContaSCANAggPar += 1
                     TimeModule.msPause(100)
 
@@ -654,12 +654,12 @@ Public Class frmDiagSelection
                     Objx.VarAddressAndSize.VarSource.StaticTableIndex = TabDiagOutRows(0)("DiagOFFTimeBitsST")
 
 
-                    StartupModule.DeviceCommunications(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(JalriRia.MainFormController._isDeviceMode, Objx)
+                    StartupModule.ServerNodes(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(JalriRia.MainFormController._isDeviceMode, Objx)
 
                     If Not Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).IsOK Then
-                        StartupModule.DeviceCommunications(0).ECTCommObj.MessaggioProblemaComunicazione(ReportDevice, MessageTexts.DialogTexts.CodModuloSoftware_1, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CodModuloSoftware_1, "CommunicationErrorMessages", "DETAILED_ERROR_DiagOFFTimeBits_Address", StartupModule.LanguageCode, Nothing), False)
+                        StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(ReportDevice, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_DiagOFFTimeBits_Address", StartupModule.LanguageCode, Nothing), False)
                     Else
-                        StartupModule.DeviceCommunications(0).ECTCommObj.WriteCAN_numero_versioni(ReportDevice, Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).ReadOnlyAddressValue, DiagOFFTimeBits, Objx.VarAddressAndSize.VarSource.VariableDesignedSize(JalriRia.MainFormController._isDeviceMode), StartupModule.DeviceCommunications(0).ECTCommObj.DevIDVAR(ReportDevice).LSBMSB)
+                        StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(ReportDevice, Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).ReadOnlyAddressValue, DiagOFFTimeBits, Objx.VarAddressAndSize.VarSource.VariableDesignedSize(JalriRia.MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(ReportDevice).LSBMSB)
                         ContaSCANAggPar += 1
                         TimeModule.msPause(100)
 
@@ -667,12 +667,12 @@ Public Class frmDiagSelection
                         Objx.VarAddressAndSize.VarSource.StaticTableIndex = TabDiagOutRows(0)("DiagONTimeBitsST")
 
 
-                        StartupModule.DeviceCommunications(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(JalriRia.MainFormController._isDeviceMode, Objx)
+                        StartupModule.ServerNodes(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(JalriRia.MainFormController._isDeviceMode, Objx)
 
                         If Not Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).IsOK Then
-                            StartupModule.DeviceCommunications(0).ECTCommObj.MessaggioProblemaComunicazione(ReportDevice, MessageTexts.DialogTexts.CodModuloSoftware_1, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CodModuloSoftware_1, "CommunicationErrorMessages", "DETAILED_ERROR_DiagONTimeBits_Address", StartupModule.LanguageCode, Nothing), False)
+                            StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(ReportDevice, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_DiagONTimeBits_Address", StartupModule.LanguageCode, Nothing), False)
                         Else
-                            StartupModule.DeviceCommunications(0).ECTCommObj.WriteCAN_numero_versioni(ReportDevice, Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).ReadOnlyAddressValue, DiagONTimeBits, Objx.VarAddressAndSize.VarSource.VariableDesignedSize(JalriRia.MainFormController._isDeviceMode), StartupModule.DeviceCommunications(0).ECTCommObj.DevIDVAR(ReportDevice).LSBMSB)
+                            StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(ReportDevice, Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).ReadOnlyAddressValue, DiagONTimeBits, Objx.VarAddressAndSize.VarSource.VariableDesignedSize(JalriRia.MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(ReportDevice).LSBMSB)
                             ContaSCANAggPar += 1
                             TimeModule.msPause(100)
 
@@ -681,12 +681,12 @@ Public Class frmDiagSelection
                             ' = 42. Reset_ECU_dopo_Diag uses CommandST of the first row alone.
                             Objx.VarAddressAndSize.VarSource.StaticTableIndex = CommandOffset + CommandST
 
-                            StartupModule.DeviceCommunications(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(JalriRia.MainFormController._isDeviceMode, Objx)
+                            StartupModule.ServerNodes(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(JalriRia.MainFormController._isDeviceMode, Objx)
 
                             If Not Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).IsOK Then
-                                StartupModule.DeviceCommunications(0).ECTCommObj.MessaggioProblemaComunicazione(ReportDevice, MessageTexts.DialogTexts.CodModuloSoftware_1, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CodModuloSoftware_1, "CommunicationErrorMessages", "DETAILED_ERROR_CommandVariable_Address", StartupModule.LanguageCode, Nothing), False)
+                                StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(ReportDevice, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_CommandVariable_Address", StartupModule.LanguageCode, Nothing), False)
                             Else
-                                StartupModule.DeviceCommunications(0).ECTCommObj.WriteCAN_numero_versioni(ReportDevice, Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).ReadOnlyAddressValue, Command, Objx.VarAddressAndSize.VarSource.VariableDesignedSize(JalriRia.MainFormController._isDeviceMode), StartupModule.DeviceCommunications(0).ECTCommObj.DevIDVAR(ReportDevice).LSBMSB)
+                                StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(ReportDevice, Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).ReadOnlyAddressValue, Command, Objx.VarAddressAndSize.VarSource.VariableDesignedSize(JalriRia.MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(ReportDevice).LSBMSB)
                                 ContaSCANAggPar += 1
 
                             End If
@@ -709,12 +709,12 @@ Public Class frmDiagSelection
 
 
                             If DiagResultST > -1 Then
-                                If StartupModule.DeviceCommunications(0).ECTCommObj.SCO_get_valore_da_posizione_tab_statica(JalriRia.MainFormController._isDeviceMode, ReportDevice, Trim(Str(DiagResultST)), ValueOfResult) Then
+                                If StartupModule.ServerNodes(0).ECTCommObj.SCO_get_valore_da_posizione_tab_statica(JalriRia.MainFormController._isDeviceMode, ReportDevice, Trim(Str(DiagResultST)), ValueOfResult) Then
                                     ResultCurrentUnsignedInteger = ValueOfResult
                                 End If
                             End If
 
-                            If StartupModule.DeviceCommunications(0).ECTCommObj.SCO_get_valore_da_posizione_tab_statica(JalriRia.MainFormController._isDeviceMode, ReportDevice, Trim(Str(DiagStatusST)), ValueOfStatus) Then
+                            If StartupModule.ServerNodes(0).ECTCommObj.SCO_get_valore_da_posizione_tab_statica(JalriRia.MainFormController._isDeviceMode, ReportDevice, Trim(Str(DiagStatusST)), ValueOfStatus) Then
 
                                 ' StatusCurrentInteger is still 0 here, so only a nonzero status
                                 ' gets in, and LedColour ends as 2 (red).
@@ -868,7 +868,7 @@ Public Class frmDiagSelection
             Exit Sub
         End If
 
-        If ApplicationContext.ConfigLocations.GetDisplayedRowCount(Me.ListaDevice) = 0 Then
+        If ApplicationContext.ConfigLocations.CountRows(Me.ListaDevice) = 0 Then
             ReportDevice = ""
             Exit Sub
         End If
@@ -1262,7 +1262,7 @@ Public Class frmDiagSelection
 
                     DeviceSelection.DevicePropertyLoader.LoadDeviceProperties(dmem, DeviceNameWasStillInXMLLogicName, ReportDevice, CommunicationErrorMessage)
 
-                    Dim VersioneCp As String = StartupModule.DeviceCommunications(0).ECTCommObj.DevIDVAR(ReportDevice).CpVersion
+                    Dim VersioneCp As String = StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(ReportDevice).CpVersion
                     Objx.DbMisBasePuro_set(ReportDevice)
                     Objx.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.AddressMicroWareUser
                     Objx.VarAddressAndSize.VarSource.StaticTableIndex = ComandoOffset_in_Variabili_End_Of_Process
@@ -1271,12 +1271,12 @@ Public Class frmDiagSelection
                     Stopper.Start()
                     ' Retries the address lookup for up to 2000 ms before reporting the error.
                     Do
-                        StartupModule.DeviceCommunications(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(JalriRia.MainFormController._isDeviceMode, Objx)
+                        StartupModule.ServerNodes(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(JalriRia.MainFormController._isDeviceMode, Objx)
                     Loop Until Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).IsOK Or Stopper.ElapsedMilliseconds > 2000
                     If Not Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).IsOK Then
-                        StartupModule.DeviceCommunications(0).ECTCommObj.MessaggioProblemaComunicazione(ReportDevice, MessageTexts.DialogTexts.CodModuloSoftware_1, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CodModuloSoftware_1, "CommunicationErrorMessages", "DETAILED_ERROR_DiagCommand_Address", StartupModule.LanguageCode, Nothing), False)
+                        StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(ReportDevice, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_DiagCommand_Address", StartupModule.LanguageCode, Nothing), False)
                     Else
-                        StartupModule.DeviceCommunications(0).ECTCommObj.WriteCAN_numero_versioni(ReportDevice, Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).ReadOnlyAddressValue, &HFF, Objx.VarAddressAndSize.VarSource.VariableDesignedSize(JalriRia.MainFormController._isDeviceMode), StartupModule.DeviceCommunications(0).ECTCommObj.DevIDVAR(ReportDevice).LSBMSB)
+                        StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(ReportDevice, Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).ReadOnlyAddressValue, &HFF, Objx.VarAddressAndSize.VarSource.VariableDesignedSize(JalriRia.MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(ReportDevice).LSBMSB)
                         ' This write is counted too, so ContaSCANAggPar never returns to 0 after a
                         ' reset.
                         ContaSCANAggPar += 1

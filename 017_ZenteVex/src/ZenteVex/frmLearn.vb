@@ -41,7 +41,7 @@ Public Class frmLearn
 
         ' Passing Me.Name ties the texts to this control's name, and campochiaveTestoMaschera
         ' becomes the key under which the device choice is saved and restored.
-        EvneZa.Carico_lingua_form(DialogTexts.LanguageTexts, StartupModule.LanguageCode, Me, Me.Name, False)
+        EvneZa.Carico_lingua_form(DialogTexts.AppMenuFile, StartupModule.LanguageCode, Me, Me.Name, False)
 
         ' Titolo frmMDI
         AppForms.AppContext.MainFormContainer.frmMDI.Title.Text = DeviceGridHelper.GetLocalizedMenuText("frmMainMenu", id_menu, Nothing)
@@ -220,7 +220,7 @@ Public Class frmLearn
 
         ' Reperisco tutti i tipi di reset
         If righe.Length > 0 Then
-            For Each dr As DataRow In DialogTexts.LanguageTexts.Tables("frmLearn").Rows
+            For Each dr As DataRow In DialogTexts.AppMenuFile.Tables("frmLearn").Rows
                 chiave = CStr(dr("ID"))
 
                 ' test per individuare i possibili reset (ID = Reset***)
@@ -285,7 +285,7 @@ Public Class frmLearn
 
         ' Reperisco tutti i tipi di regolazione
         If righe.Length > 0 Then
-            For Each dr As DataRow In DialogTexts.LanguageTexts.Tables("frmLearn").Rows
+            For Each dr As DataRow In DialogTexts.AppMenuFile.Tables("frmLearn").Rows
                 chiave = CStr(dr("ID"))
 
                 ' test per individuare le possibili posizioni (ID = ***Position***),
@@ -374,8 +374,8 @@ Public Class frmLearn
         Dim multiDevIDstr As String = StartupModule.SharedData.GetDeviceFileFullPathWithMultiDeviceIDIFRequired(ListaDevice, iDevId)
 
         ' Both conditions are evaluated, because VB And does not short-circuit.
-        If ConfigLocations.GetRowCount(ListaDevice) > 0 And ListaDevice.SelectedRows.Count > 0 Then
-            ConfigLocations.SaveSetting(campochiaveTestoMaschera, "Device", multiDevIDstr, _
+        If ConfigLocations.CountRows(ListaDevice) > 0 And ListaDevice.SelectedRows.Count > 0 Then
+            ConfigLocations.ResetCallbackMenuBack(campochiaveTestoMaschera, "Device", multiDevIDstr, _
                                                 StartupModule.SharedData.GetIdUnicoDaRiga(theDev))
         End If
     End Sub
@@ -434,7 +434,7 @@ Public Class frmLearn
 
                 ' acquisisco la corrispondente revisione di versione del programma
                 Dim VersProg As String
-                VersProg = StartupModule.DbPLC(0).ECTCommObj.DevIDVAR(MymultiDevIDx).CpVersion
+                VersProg = StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(MymultiDevIDx).CpVersion
 
                 ' Reperisco le righe delle variabili Learn
                 Dim rows2() As System.Data.DataRow = NuovoDataset.Tables("MemoryMap").Select("LearnEnable = true")
@@ -464,14 +464,14 @@ Public Class frmLearn
                         obj.DbMisBasePuro_set(MymultiDevIDx)
 
                         obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode) = _
-                            StartupModule.DbPLC(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(MainFormController._isDeviceMode, MymultiDevIDx, "", "", CStr(ActualRow2(campochiave)), _
+                            StartupModule.ServerNodes(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(MainFormController._isDeviceMode, MymultiDevIDx, "", "", CStr(ActualRow2(campochiave)), _
                                                                   obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode))
 
                         ' When the address cannot be resolved, a communication error is shown and
                         ' nothing is written to CAN.
                         If Not obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).IsOK Then
                             ' ERRORE
-                            StartupModule.DbPLC(0).ECTCommObj.MessaggioProblemaComunicazione(MymultiDevIDx, DialogTexts.MenuTexts, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(DialogTexts.MenuTexts, "CommunicationErrorMessages", "DETAILED_ERROR_LearnReset_Address", StartupModule.LanguageCode, Nothing), False)
+                            StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(MymultiDevIDx, DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_LearnReset_Address", StartupModule.LanguageCode, Nothing), False)
                         Else
 
                             ' Reperisco la domanda da impostare sull'interfaccia CAN
@@ -480,8 +480,8 @@ Public Class frmLearn
                                 ' the tab. AddressDiInvioLearn stays 0 on this path.
                                 Case "XA_ResetAddress"
                                     ' Scrivo la richiesta sulle interfacce CAN presenti
-                                    StartupModule.DbPLC(0).ECTCommObj.WriteCAN_numero_versioni(MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
-                                                                              &H5352&, obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode), StartupModule.DbPLC(0).ECTCommObj.DevIDVAR(MymultiDevIDx).LSBMSB _
+                                    StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
+                                                                              &H5352&, obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(MymultiDevIDx).LSBMSB _
                                                                               )
 
                                 Case "XA_ResetFuelLearnAddress"
@@ -490,8 +490,8 @@ Public Class frmLearn
                                     AddressDiInvioLearn = 3 + ListaDestTab.SelectedIndex
 
                                     ' Scrivo la richiesta sulle interfacce CAN presenti
-                                    StartupModule.DbPLC(0).ECTCommObj.WriteCAN_numero_versioni(MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
-                                                                              AddressDiInvioLearn, obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode), StartupModule.DbPLC(0).ECTCommObj.DevIDVAR(MymultiDevIDx).LSBMSB _
+                                    StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
+                                                                              AddressDiInvioLearn, obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(MymultiDevIDx).LSBMSB _
                                                                               )
 
                                 Case "XA_ResetBoostLearnAddress"
@@ -499,8 +499,8 @@ Public Class frmLearn
                                     AddressDiInvioLearn = 6 + ListaDestTab.SelectedIndex
 
                                     ' Scrivo la richiesta sulle interfacce CAN presenti
-                                    StartupModule.DbPLC(0).ECTCommObj.WriteCAN_numero_versioni(MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
-                                                                              AddressDiInvioLearn, obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode), StartupModule.DbPLC(0).ECTCommObj.DevIDVAR(MymultiDevIDx).LSBMSB _
+                                    StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
+                                                                              AddressDiInvioLearn, obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(MymultiDevIDx).LSBMSB _
                                                                               )
 
                                 Case "XA_ResetKnockLearnAddress"
@@ -508,8 +508,8 @@ Public Class frmLearn
                                     AddressDiInvioLearn = 9 + ListaDestTab.SelectedIndex
 
                                     ' Scrivo la richiesta sulle interfacce CAN presenti
-                                    StartupModule.DbPLC(0).ECTCommObj.WriteCAN_numero_versioni(MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
-                                                                              AddressDiInvioLearn, obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode), StartupModule.DbPLC(0).ECTCommObj.DevIDVAR(MymultiDevIDx).LSBMSB _
+                                    StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
+                                                                              AddressDiInvioLearn, obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(MymultiDevIDx).LSBMSB _
                                                                               )
                             End Select
 
@@ -520,7 +520,7 @@ Public Class frmLearn
                             ' Richiedo lo stato alla macchina
                             Dim rispostaLearn() As Byte = {}
 
-                            StartupModule.DbPLC(0).ECTCommObj.SCO_ReadDataCAN(MainFormController._isDeviceMode, MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
+                            StartupModule.ServerNodes(0).ECTCommObj.SCO_ReadDataCAN(MainFormController._isDeviceMode, MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
                                                                 obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode), StatoLettura, AddressDellaRispostaDaConfrontare, rispostaLearn)
 
                             ' A key that matches no write case above still goes to Case Else, with
@@ -543,9 +543,9 @@ Public Class frmLearn
                                     Next
 
                                     If OK_stringa Then
-                                        Call MessageBoxHelper.MyMsgBox(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.LanguageTexts, DialogTexts.MenuTexts, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 26, Nothing)
+                                        Call CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 26, Nothing)
                                     Else
-                                        Call MessageBoxHelper.MyMsgBox(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.LanguageTexts, DialogTexts.MenuTexts, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 27, Nothing)
+                                        Call CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 27, Nothing)
                                     End If
 
                                 ' Tab-based resets report the tab number as a message parameter,
@@ -560,9 +560,9 @@ Public Class frmLearn
 
                                     ' La risposta attesa è la richiesta + &H80
                                     If AddressDellaRispostaDaConfrontare = AddressDiInvioLearn + 128 Then
-                                        Call MessageBoxHelper.MyMsgBox(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.LanguageTexts, DialogTexts.MenuTexts, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 26, sParams)
+                                        Call CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 26, sParams)
                                     Else
-                                        Call MessageBoxHelper.MyMsgBox(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.LanguageTexts, DialogTexts.MenuTexts, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 27, sParams)
+                                        Call CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 27, sParams)
                                     End If
 
                                     ' Azzero la richiesta
@@ -570,8 +570,8 @@ Public Class frmLearn
 
                                     ' The request variable is cleared by writing 0 whatever the
                                     ' result. The general reset branch does not clear it.
-                                    StartupModule.DbPLC(0).ECTCommObj.WriteCAN_numero_versioni(MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
-                                                                      AddressDiInvioLearn, obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode), StartupModule.DbPLC(0).ECTCommObj.DevIDVAR(MymultiDevIDx).LSBMSB _
+                                    StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
+                                                                      AddressDiInvioLearn, obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(MymultiDevIDx).LSBMSB _
                                                                       )
                             End Select
                         End If
@@ -621,7 +621,7 @@ Public Class frmLearn
 
                 ' acquisisco la corrispondente revisione di versione del programma
                 Dim VersProg As String
-                VersProg = StartupModule.DbPLC(0).ECTCommObj.DevIDVAR(MymultiDevIDx).CpVersion
+                VersProg = StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(MymultiDevIDx).CpVersion
 
                 Dim tb As System.Data.DataTable
                 tb = NuovoDataset.Tables("MemoryMap")
@@ -636,12 +636,12 @@ Public Class frmLearn
                     obj.DbMisBasePuro_set(MymultiDevIDx)
 
                     obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode) = _
-                        StartupModule.DbPLC(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(MainFormController._isDeviceMode, MymultiDevIDx, "", "", CStr(rows(0)(campochiave)), _
+                        StartupModule.ServerNodes(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(MainFormController._isDeviceMode, MymultiDevIDx, "", "", CStr(rows(0)(campochiave)), _
                                                               obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode))
 
                     If Not obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).IsOK Then
                         ' ERRORE
-                        StartupModule.DbPLC(0).ECTCommObj.MessaggioProblemaComunicazione(MymultiDevIDx, DialogTexts.MenuTexts, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(DialogTexts.MenuTexts, "CommunicationErrorMessages", "DETAILED_ERROR_MinLearn_Address", StartupModule.LanguageCode, Nothing), False)
+                        StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(MymultiDevIDx, DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_MinLearn_Address", StartupModule.LanguageCode, Nothing), False)
                     Else
 
                         ' Reperisco la domanda da impostare sull'interfaccia CAN
@@ -658,8 +658,8 @@ Public Class frmLearn
                         End Select
 
                         ' Scrivo la richiesta sulle interfacce CAN presenti
-                        StartupModule.DbPLC(0).ECTCommObj.WriteCAN_numero_versioni(MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
-                                                                recommand, obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode), StartupModule.DbPLC(0).ECTCommObj.DevIDVAR(MymultiDevIDx).LSBMSB _
+                        StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
+                                                                recommand, obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(MymultiDevIDx).LSBMSB _
                                                                  )
 
                         TimeModule.msPause(100)
@@ -667,26 +667,26 @@ Public Class frmLearn
                         ' Richiedo lo stato alla macchina
                         Dim rispostaLearn() As Byte = {}
 
-                        StartupModule.DbPLC(0).ECTCommObj.SCO_ReadDataCAN(MainFormController._isDeviceMode, MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
+                        StartupModule.ServerNodes(0).ECTCommObj.SCO_ReadDataCAN(MainFormController._isDeviceMode, MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
                                                             obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode), StatoLettura, AddressDellaRispostaDaConfrontare, rispostaLearn)
 
                         ' La risposta attesa è la richiesta + &H80
                         If AddressDellaRispostaDaConfrontare = recommand + 128 Then
                             blnMin = True
 
-                            Call MessageBoxHelper.MyMsgBox(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.LanguageTexts, DialogTexts.MenuTexts, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 65, Nothing)
+                            Call CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 65, Nothing)
                         Else
                             blnMin = False
 
-                            Call MessageBoxHelper.MyMsgBox(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.LanguageTexts, DialogTexts.MenuTexts, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 66, Nothing)
+                            Call CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 66, Nothing)
                         End If
 
                         ' Azzero la richiesta
                         recommand = 0
                         ' The command is reset to 0 after every attempt, whether it succeeded or
                         ' failed.
-                        StartupModule.DbPLC(0).ECTCommObj.WriteCAN_numero_versioni(MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
-                                                                  recommand, obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode), StartupModule.DbPLC(0).ECTCommObj.DevIDVAR(MymultiDevIDx).LSBMSB _
+                        StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
+                                                                  recommand, obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(MymultiDevIDx).LSBMSB _
                                                                   )
 
                         ' Se la risposta è corretta abilito i tasti
@@ -746,7 +746,7 @@ Public Class frmLearn
 
                 ' acquisisco la corrispondente revisione di versione del programma
                 Dim VersProg As String
-                VersProg = StartupModule.DbPLC(0).ECTCommObj.DevIDVAR(MymultiDevIDx).CpVersion
+                VersProg = StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(MymultiDevIDx).CpVersion
 
                 Dim tb As System.Data.DataTable
                 Dim rows() As System.Data.DataRow
@@ -761,12 +761,12 @@ Public Class frmLearn
                     obj.DbMisBasePuro_set(MymultiDevIDx)
 
                     obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode) = _
-                        StartupModule.DbPLC(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(MainFormController._isDeviceMode, MymultiDevIDx, "", "", CStr(rows(0)(campochiave)), _
+                        StartupModule.ServerNodes(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(MainFormController._isDeviceMode, MymultiDevIDx, "", "", CStr(rows(0)(campochiave)), _
                                                               obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode))
 
                     If Not obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).IsOK Then
                         ' ERRORE
-                        StartupModule.DbPLC(0).ECTCommObj.MessaggioProblemaComunicazione(MymultiDevIDx, DialogTexts.MenuTexts, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(DialogTexts.MenuTexts, "CommunicationErrorMessages", "DETAILED_ERROR_MaxLearn_Address", StartupModule.LanguageCode, Nothing), False)
+                        StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(MymultiDevIDx, DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_MaxLearn_Address", StartupModule.LanguageCode, Nothing), False)
                     Else
 
                         ' Reperisco la domanda da impostare sull'interfaccia CAN
@@ -782,8 +782,8 @@ Public Class frmLearn
                         End Select
 
                         ' Scrivo la richiesta sulle interfacce CAN presenti
-                        StartupModule.DbPLC(0).ECTCommObj.WriteCAN_numero_versioni(MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
-                                                                Recommand, obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode), StartupModule.DbPLC(0).ECTCommObj.DevIDVAR(MymultiDevIDx).LSBMSB _
+                        StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
+                                                                Recommand, obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(MymultiDevIDx).LSBMSB _
                                                                  )
 
                         TimeModule.msPause(100)
@@ -791,7 +791,7 @@ Public Class frmLearn
                         ' Richiedo lo stato alla macchina
                         Dim rispostaLearn() As Byte = {}
 
-                        StartupModule.DbPLC(0).ECTCommObj.SCO_ReadDataCAN(MainFormController._isDeviceMode, MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
+                        StartupModule.ServerNodes(0).ECTCommObj.SCO_ReadDataCAN(MainFormController._isDeviceMode, MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
                                                             obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode), StatoLettura, AddressDellaRispostaDaConfrontare, rispostaLearn)
 
                         ' For example, the throttle maximum sends 2 and expects 130.
@@ -799,20 +799,20 @@ Public Class frmLearn
 
                             blnMax = True
 
-                            Call MessageBoxHelper.MyMsgBox(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.LanguageTexts, DialogTexts.MenuTexts, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 67, Nothing)
+                            Call CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 67, Nothing)
 
                         Else
 
                             blnMax = False
 
-                            Call MessageBoxHelper.MyMsgBox(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.LanguageTexts, DialogTexts.MenuTexts, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 68, Nothing)
+                            Call CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 68, Nothing)
 
                         End If
 
                         ' Azzero la richiesta
                         Recommand = 0
-                        StartupModule.DbPLC(0).ECTCommObj.WriteCAN_numero_versioni(MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
-                                                                  Recommand, obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode), StartupModule.DbPLC(0).ECTCommObj.DevIDVAR(MymultiDevIDx).LSBMSB _
+                        StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(MymultiDevIDx, obj.VarAddressAndSize.VarSource.FullAddressProperty(MainFormController._isDeviceMode).ReadOnlyAddressValue, _
+                                                                  Recommand, obj.VarAddressAndSize.VarSource.VariableDesignedSize(MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(MymultiDevIDx).LSBMSB _
                                                                   )
 
                         ' Se la risposta è corretta abilito i tasti
@@ -901,14 +901,14 @@ Public Class frmLearn
 
             If Not CommandFlags.DongleValid Then
 
-                If StartupModule.DbPLC(0).ECTCommObj.SCO_InterfacciaCollegata() Or _
+                If StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or _
                     MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId) Then
 
                     Dim myArr(0) As String
 
                     myArr(0) = "Learn"
 
-                    DeviceGridHelper.AbilitaDisabilitaFinestreImpedimenti(DialogTexts.LanguageTexts, DialogTexts.MenuTexts, StartupModule.LanguageCode, myArr)
+                    DeviceGridHelper.AbilitaDisabilitaFinestreImpedimenti(DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, myArr)
 
                 End If
 
@@ -918,12 +918,12 @@ Public Class frmLearn
                 ' blocking CAN exchange, so no second command can start meanwhile.
                 Me.Enabled = False
 
-                BusyIndicator.disattiva_movimenti_tab_bar_menu(MyTimer)
+                BusyIndicator.Start(MyTimer)
                 ' The bare key is wrapped here. With the fuel fallback key "Reset" this gives
                 ' XA_ResetAddress.
                 reset_Learn("XA_" & sCampoDB_Reset(TipoDiReset.SelectedIndex) & "Address")
 
-                BusyIndicator.attiva_movimenti_tab_bar_menu(MyTimer)
+                BusyIndicator.Stop(MyTimer)
 
                 Me.Enabled = True
 
@@ -946,27 +946,27 @@ Public Class frmLearn
 
             If Not CommandFlags.DongleValid Then
 
-                If StartupModule.DbPLC(0).ECTCommObj.SCO_InterfacciaCollegata() Or _
+                If StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or _
                     MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId) Then
 
                     Dim myArr(0) As String
 
                     myArr(0) = "Learn"
 
-                    DeviceGridHelper.AbilitaDisabilitaFinestreImpedimenti(DialogTexts.LanguageTexts, DialogTexts.MenuTexts, StartupModule.LanguageCode, myArr)
+                    DeviceGridHelper.AbilitaDisabilitaFinestreImpedimenti(DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, myArr)
 
                 End If
 
             Else
 
                 Me.Enabled = False
-                BusyIndicator.disattiva_movimenti_tab_bar_menu(MyTimer)
+                BusyIndicator.Start(MyTimer)
 
                 ' The array already holds the full column name, so the calibration key is passed
                 ' on as is.
                 ok_apprendimento_minimo(sCampoDB_ReadParam(TipoDiRegolazione.SelectedIndex))
 
-                BusyIndicator.attiva_movimenti_tab_bar_menu(MyTimer)
+                BusyIndicator.Stop(MyTimer)
 
                 Me.Enabled = True
             End If
@@ -986,25 +986,25 @@ Public Class frmLearn
 
             If Not CommandFlags.DongleValid Then
 
-                If StartupModule.DbPLC(0).ECTCommObj.SCO_InterfacciaCollegata() Or _
+                If StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or _
                     MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId) Then
 
                     Dim myArr(0) As String
 
                     myArr(0) = "Learn"
 
-                    DeviceGridHelper.AbilitaDisabilitaFinestreImpedimenti(DialogTexts.LanguageTexts, DialogTexts.MenuTexts, StartupModule.LanguageCode, myArr)
+                    DeviceGridHelper.AbilitaDisabilitaFinestreImpedimenti(DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, myArr)
 
                 End If
 
             Else
 
                 Me.Enabled = False
-                BusyIndicator.disattiva_movimenti_tab_bar_menu(MyTimer)
+                BusyIndicator.Start(MyTimer)
 
                 ok_apprendimento_massimo(sCampoDB_ReadParam(TipoDiRegolazione.SelectedIndex))
 
-                BusyIndicator.attiva_movimenti_tab_bar_menu(MyTimer)
+                BusyIndicator.Stop(MyTimer)
                 Me.Enabled = True
 
             End If

@@ -35,7 +35,7 @@ Public Class frmMemoryDownload
         Caller_Id_menu = Trasforma_CallerName(id_menu)
 
         ImpostaFrmMemoryDownLoad()
-        Carico_lingua_form(DialogTexts.ML_DOWNLOAD, StartupModule.LanguageCode, Me, Name, False)
+        Carico_lingua_form(DialogTexts.AppMenuFile, StartupModule.LanguageCode, Me, Name, False)
         'aggiorno Titolo MDI
         AppForms.AppContext.MainFormContainer.frmMDI.Title.Text = DeviceGridHelper.GetLocalizedMenuText("frmMainMenu", id_menu, Nothing)
 
@@ -59,8 +59,8 @@ Public Class frmMemoryDownload
             strFileDaRiga = StartupModule.SharedData.GetDeviceFileFullPathWithMultiDeviceIDIFRequired(ListaDevice, ActRow)
         End If
         'VEDO A QUALE RIGA è APPLICATO IL COMANDO 
-        If ApplicationContext.ConfigLocations.CountGridRows(ListaDevice) > 0 And ListaDevice.SelectedRows.Count > 0 Then
-            ApplicationContext.ConfigLocations.SaveSelectedDevice(Caller_Id_menu, "Device", strFileDaRiga, StartupModule.SharedData.GetIdUnicoDaRiga(DaRiga))
+        If ApplicationContext.ConfigLocations.CountRows(ListaDevice) > 0 And ListaDevice.SelectedRows.Count > 0 Then
+            ApplicationContext.ConfigLocations.ResetCallbackMenuBack(Caller_Id_menu, "Device", strFileDaRiga, StartupModule.SharedData.GetIdUnicoDaRiga(DaRiga))
         End If
         ' Disabling the grid first stops SelectionChanged from reloading the types list while the
         ' control closes.
@@ -267,7 +267,7 @@ Public Class frmMemoryDownload
 
                 ' Read after LoadDeviceProperties, which fills the DeviceKey used as the lookup
                 ' key here.
-                CpVersion = StartupModule.IrFrameManager(0).ECTCommObj.DevIDVAR(DeviceKey).CpVersion
+                CpVersion = StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(DeviceKey).CpVersion
 
                 Dim tb As DataTable = ds.Tables("TabDownloadAddresses")
                 ' This index picks the row of TabDownloadAddresses because Tipi was filled from
@@ -278,8 +278,8 @@ Public Class frmMemoryDownload
                     NomeDiDefault = CStr(tb.Rows(indice)("Type"))
                     Indirizzo_assoluto = New AddressS 'inizializzo senza size
                     Dim OutErrorMessage As Integer
-                    Dim IndirizzoOk As Boolean = StartupModule.IrFrameManager(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(MainFormController._isDeviceMode, DeviceKey, False, True)
-                    Indirizzo_assoluto = StartupModule.IrFrameManager(0).ECTCommObj.IndirizzoSToAssoluto(MainFormController._isDeviceMode, _
+                    Dim IndirizzoOk As Boolean = StartupModule.ServerNodes(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(MainFormController._isDeviceMode, DeviceKey, False, True)
+                    Indirizzo_assoluto = StartupModule.ServerNodes(0).ECTCommObj.IndirizzoSToAssoluto(MainFormController._isDeviceMode, _
                                                                                        DeviceKey, _
                                                                                        "", "", _
                                                                                        tb.Rows(indice), _
@@ -336,8 +336,8 @@ Public Class frmMemoryDownload
         ' Outside emulation no download happens here: a warning is shown, and only when an
         ' interface is connected or the device is on Ethernet.
         If Not CommandFlags.FlagEmulationIsActivated Then
-            If StartupModule.IrFrameManager(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId) Then
-                DeviceGridHelper.ShowTranslatedMessage(DialogTexts.ML_DOWNLOAD, DialogTexts.ML_DOWNLOAD_WARNING, StartupModule.LanguageCode, {"Memory download"})
+            If StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId) Then
+                DeviceGridHelper.ShowTranslatedMessage(DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, {"Memory download"})
             End If
         Else
             ' Form, main bar and timer stay disabled for the whole download so neither the user
@@ -350,7 +350,7 @@ Public Class frmMemoryDownload
             ' With no description the user is asked to confirm, and the name becomes the
             ' 8-character stem of an 8.3 random file name.
             If KeyDescription.Trim = "" Then
-                ValueConferma = MessageBoxHelper.ShowTranslatedMsgBox(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.ML_DOWNLOAD, DialogTexts.ML_DOWNLOAD_WARNING, StartupModule.LanguageCode, MsgBoxStyle.YesNo, 83, Nothing)
+                ValueConferma = CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.YesNo, 83, Nothing)
                 KeyDescription = System.IO.Path.GetFileNameWithoutExtension(System.IO.Path.GetRandomFileName)
             End If
             If ValueConferma = MsgBoxResult.Yes Then
@@ -422,7 +422,7 @@ Public Class frmMemoryDownload
         'tolgo righe non visibili
         StartupModule.SharedData.EliminaNodiRigheInvisibili(ListaDevice)
         ' With no rows left the grid stays disabled and no row is selected.
-        If ApplicationContext.ConfigLocations.CountGridRows(ListaDevice) <> 0 Then
+        If ApplicationContext.ConfigLocations.CountRows(ListaDevice) <> 0 Then
             'carico le impostazioni della vecchia dataGrid
             ProgrammingConstants.SelectDeviceRow(ListaDevice, Caller_Id_menu, "Device")
             CorreggiRappresentazioneVerticalScrollBarDataGridView(ListaDevice)
@@ -481,7 +481,7 @@ Public Class frmMemoryDownload
         ' first.
         If ListaDevice.Enabled Then
             AggiornaSettaggiDeviceFrmMemoryDownLoad()
-            ConnectionManager.SonoCliccatoSuUnaRiga(ListaDevice)
+            ConnectionManager.Scroll_Lista_Devices_All_Desired_CurrentCondition(ListaDevice)
             DeviceGridHelper.AttachGridAndApply(ListaDevice)
         End If
     End Sub

@@ -23,8 +23,8 @@ Partial Public Class frmReceive
                 ' The folder opens only if the typed path exists and the helper confirms.
                 ' Validation runs afterwards in every case.
                 If IO.Directory.Exists(indirizzo.Text) = True Then
-                    If MessageBoxHelper.There_is_crea_cartella(TreeDirectoryControl, indirizzo.Text) = True Then
-                        Apri_Cartella(MessageBoxHelper.Get_CurrentSelectedDirectory(TreeDirectoryControl))
+                    If CalneZa.MessageModule.MessageBoxHelper.There_is_crea_cartella(TreeDirectoryControl, indirizzo.Text) = True Then
+                        Apri_Cartella(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl))
                     End If
                 End If
                 Validazione_indirizzo()
@@ -37,8 +37,8 @@ Partial Public Class frmReceive
 
         ' On leaving the box, text that differs from the grid's selection is replaced by that
         ' selection and then validated.
-        If indirizzo.Enabled = True AndAlso indirizzo.Text.ToUpper <> MessageBoxHelper.Get_CurrentSelectedDirectory(TreeDirectoryControl).ToUpper Then
-            indirizzo.Text = MessageBoxHelper.Get_CurrentSelectedDirectory(TreeDirectoryControl)
+        If indirizzo.Enabled = True AndAlso indirizzo.Text.ToUpper <> CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl).ToUpper Then
+            indirizzo.Text = CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl)
             Validazione_indirizzo()
         End If
     End Sub
@@ -55,7 +55,7 @@ Partial Public Class frmReceive
         Dim myReturnValue As Boolean = False
         ' Typed text counts as valid only if it matches the folder selected in the directory grid,
         ' ignoring case. On a mismatch the box turns red and the watcher keeps its old path.
-        If indirizzo.Text.ToUpper = MessageBoxHelper.Get_CurrentSelectedDirectory(TreeDirectoryControl).ToUpper Then
+        If indirizzo.Text.ToUpper = CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl).ToUpper Then
             indirizzo.BackColor = Color.White
             ' The watcher is switched off while its Path changes and back on afterwards, so events
             ' resume only for the new folder.
@@ -74,7 +74,7 @@ Partial Public Class frmReceive
     Sub Load2(ByVal id_menu As String)
         ' Every setting this panel saves or loads is stored under this key, per user.
         _addressText = DorroLio.EFIDbModule.Trasforma_CallerName(id_menu)
-        CalneZa.EvneZa.Carico_lingua_form(DialogTexts.Form_language_ID, StartupModule.LanguageCode, Me, Me.Name, False)
+        CalneZa.EvneZa.Carico_lingua_form(DialogTexts.AppMenuFile, StartupModule.LanguageCode, Me, Me.Name, False)
         frmMDI.Title.Text = DeviceGridHelper.GetLocalizedMenuText("frmMainMenu", id_menu, Nothing)
         Gestione_frmReceive_inizializzazione()
         Me.InfoLabel.Text = DeviceGridHelper.GetLocalizedMenuText("ToolTip", "F5", Nothing)
@@ -99,35 +99,35 @@ Partial Public Class frmReceive
         Dim cartellacorrente As String
         cartellacorrente = indirizzo.Text
         ' The current folder is saved before the history is rebuilt from it.
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.LoggedCurrentUser, _addressText, "Directory", cartellacorrente, False, False)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, _addressText, "Directory", cartellacorrente, False, False)
 
         Dim listDirectoryH As New List(Of String)
         Dim strdirectoryh As String
-        listDirectoryH = ConnectionManager.Lista(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.LoggedCurrentUser, _addressText, "DirectoryH", False), cartellacorrente)
-        strdirectoryh = ConnectionManager.Stringa_da_lista(listDirectoryH)
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.LoggedCurrentUser, _addressText, "DirectoryH", strdirectoryh, False, False)
-        ConnectionManager.put_in_alto_history(indirizzo, listDirectoryH)
+        listDirectoryH = ConnectionManager.AddPathToHistory(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, _addressText, "DirectoryH", False), cartellacorrente)
+        strdirectoryh = ConnectionManager.JoinPathHistory(listDirectoryH)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, _addressText, "DirectoryH", strdirectoryh, False, False)
+        ConnectionManager.FillPathHistory(indirizzo, listDirectoryH)
 
         ' Only the first selected row is saved.
         If Me.ListaDevice.SelectedRows.Count > 0 Then
             Dim myRowIndex = Me.ListaDevice.SelectedRows(0).Index
             Dim iddevice As Integer = CInt(Me.ListaDevice.Rows(myRowIndex).Cells("DeviceIndexColumn").Value)
             Dim strpath = StartupModule.SharedData.GetDeviceFileFullPathWithMultiDeviceIDIFRequired(Me.ListaDevice, myRowIndex)
-            ConfigLocations.SalvaOggetto(_addressText, "Device", strpath, StartupModule.SharedData.GetIdUnicoDaRiga(iddevice))
+            ConfigLocations.ResetCallbackMenuBack(_addressText, "Device", strpath, StartupModule.SharedData.GetIdUnicoDaRiga(iddevice))
         End If
 
         ' Only the first checked index is stored. With nothing checked no save happens, so any
         ' earlier stored value stays.
         If Me.ListaSourcetab.CheckedItems.Count > 0 Then
 
-            StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.LoggedCurrentUser, _addressText, "listaSourceTab", Me.ListaSourcetab.CheckedIndices(0), False, False)
+            StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, _addressText, "listaSourceTab", Me.ListaSourcetab.CheckedIndices(0), False, False)
         End If
 
 
 
         If Me.DescriptorsList.CheckedIndices.Count > 0 Then
 
-            StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.LoggedCurrentUser, _addressText, "Descriptor", Me.DescriptorsList.CheckedIndices(0), False, False)
+            StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, _addressText, "Descriptor", Me.DescriptorsList.CheckedIndices(0), False, False)
         End If
 
 

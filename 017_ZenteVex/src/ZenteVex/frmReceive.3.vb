@@ -88,13 +88,13 @@ Partial Public Class frmReceive
 
             DeviceSelection.DevicePropertyLoader.LoadDeviceProperties(MyadoDeviceDs, EnableTelaiErrore, MyRomFilePath, ComSelezionata)
 
-            CodiceDecimale = StartupModule.ComTab(0).ECTCommObj.ContenutoCampoGetPassSt(MyadoDeviceDs)
+            CodiceDecimale = StartupModule.ServerNodes(0).ECTCommObj.ContenutoCampoGetPassSt(MyadoDeviceDs)
 
             'mantis 1718
-            Dim CpVersion As Short = StartupModule.ComTab(0).ECTCommObj.DevIDVAR(ComSelezionata).CpVersion 'CpVersion
+            Dim CpVersion As Short = StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(ComSelezionata).CpVersion 'CpVersion
 
             Dim MyString As String
-            MyString = StartupModule.ComTab(0).ECTCommObj.ContenutoCampoCsiFromOpenedDatabase(MyadoDeviceDs)
+            MyString = StartupModule.ServerNodes(0).ECTCommObj.ContenutoCampoCsiFromOpenedDatabase(MyadoDeviceDs)
             Dim MyDtMemoryMap As DataTable = MyadoDeviceDs.Tables("MemoryMap")
             Dim MycalibrRowArray() As DataRow = MyadoDeviceDs.Tables("MemoryMap").Select("CalibrationType=" & Str(DeviceGridHelper.LastByteValue), "Counter ASC")
             Dim ThrowAwayRowsArrayDeviceNew_D As DataRow() = {}
@@ -115,9 +115,9 @@ Partial Public Class frmReceive
             'mantis 2857
             _pathText = DeviceGridHelper.GetFileExtensionByType(MyadoDeviceDs, DeviceGridHelper.LastByteValue)
 
-            If StartupModule.ComTab(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(JalriRia.MainFormController._isDeviceMode, ComSelezionata, False, True).IsOK = False Then
+            If StartupModule.ServerNodes(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(JalriRia.MainFormController._isDeviceMode, ComSelezionata, False, True).IsOK = False Then
                 'errore nella selezionata della tabella standard
-                StartupModule.ComTab(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, "", False)
+                StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, "", False)
                 MyadoDeviceDs.Dispose()
                 Exit Sub
 
@@ -126,16 +126,16 @@ Partial Public Class frmReceive
             If MyDtMemoryMap.Columns.Contains("XA_AMMStartAddress") = True Then
                 ' The first calibration row by Counter gives the initial block start. The
                 ' readable-calibration branch below uses it to derive the end address.
-                MyAddressBlockStartIniziale = StartupModule.ComTab(0).ECTCommObj.Get_XA_AMMStartAddress(JalriRia.MainFormController._isDeviceMode, ComSelezionata, MycalibrRowArray(0), "XA_AMMStartAddress")
+                MyAddressBlockStartIniziale = StartupModule.ServerNodes(0).ECTCommObj.Get_XA_AMMStartAddress(JalriRia.MainFormController._isDeviceMode, ComSelezionata, MycalibrRowArray(0), "XA_AMMStartAddress")
                 If MyAddressBlockStartIniziale.IsOK = False Then
                     'errore nella selezionata della tabella standard
-                    StartupModule.ComTab(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_FirstCalibration_Address", StartupModule.LanguageCode, Nothing), False)
+                    StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_FirstCalibration_Address", StartupModule.LanguageCode, Nothing), False)
                     MyadoDeviceDs.Dispose()
                     Exit Sub
                 End If
             End If
 
-            ReadableCalibration = StartupModule.ComTab(0).ECTCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(MycalibrRowArray(0), ComSelezionata, CalneZa.EvneZa.ContenutoCampoStpp(MyString), CodiceDecimale <> "", MyAddressFirstCalibration)
+            ReadableCalibration = StartupModule.ServerNodes(0).ECTCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(MycalibrRowArray(0), ComSelezionata, CalneZa.EvneZa.ContenutoCampoStpp(MyString), CodiceDecimale <> "", MyAddressFirstCalibration)
 
 
             Dim blnBinaryFormatEnable As Boolean = False
@@ -148,18 +148,18 @@ Partial Public Class frmReceive
             End If
 
             If MyDtMemoryMap.Columns.Contains("XA_AMMStartAddress") = True Then
-                MyAddressBlockStart = StartupModule.ComTab(0).ECTCommObj.Get_XA_AMMStartAddress(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), "XA_AMMStartAddress")
+                MyAddressBlockStart = StartupModule.ServerNodes(0).ECTCommObj.Get_XA_AMMStartAddress(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), "XA_AMMStartAddress")
                 If MyAddressBlockStart.IsOK = False Then
                     'errore nella selezionata della tabella standard
-                    StartupModule.ComTab(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, "", False)
+                    StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, "", False)
                     MyadoDeviceDs.Dispose()
                     Exit Sub
                 End If
             End If
 
-            If StartupModule.ComTab(0).ECTCommObj.GetLunghezzaTabella(JalriRia.MainFormController._isDeviceMode, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), ComSelezionata, "XA_AMMStartAddress", "XA_AMMStopAddress", "XAV_SizeValue", LunghezzaTabella) = False Then
+            If StartupModule.ServerNodes(0).ECTCommObj.GetLunghezzaTabella(JalriRia.MainFormController._isDeviceMode, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), ComSelezionata, "XA_AMMStartAddress", "XA_AMMStopAddress", "XAV_SizeValue", LunghezzaTabella) = False Then
                 'errore ricavo lunghezza
-                StartupModule.ComTab(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_CalibrationSize", StartupModule.LanguageCode, Nothing), False)
+                StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_CalibrationSize", StartupModule.LanguageCode, Nothing), False)
                 MyadoDeviceDs.Dispose()
                 Exit Sub
             End If
@@ -170,7 +170,7 @@ Partial Public Class frmReceive
                 ReDim MyArrayTableForReceive(LunghezzaTabella)
             Catch ex As Exception
                 CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
-                Call ControlHelper.MessageBoxHelper.MyHandleError1000(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.ErrorsDatabase, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 89, {Trim(Str(LunghezzaTabella))})
+                Call CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 89, {Trim(Str(LunghezzaTabella))})
                 MyadoDeviceDs.Dispose()
                 Exit Sub
             End Try
@@ -189,7 +189,7 @@ Partial Public Class frmReceive
             If ReadableCalibration = True Then
                 'errore ricavo hiLwAddress parola di ascii dell'inizio della calibrazione
                 If MyAddressFirstCalibration.IsOK = False Then
-                    StartupModule.ComTab(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_FirstCalibration_Address", StartupModule.LanguageCode, Nothing), False)
+                    StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_FirstCalibration_Address", StartupModule.LanguageCode, Nothing), False)
                     MyadoDeviceDs.Dispose()
                     Exit Sub
                 End If
@@ -223,9 +223,9 @@ Partial Public Class frmReceive
                 If ReadableCalibrationDownload Then
                     ' The map must be opened before a readable calibration can be read. A failure
                     ' aborts with the ReadableCalibration message.
-                    If StartupModule.ComTab(0).ECTCommObj.ApriMappa(ComSelezionata, CodiceDecimale, IndiceEffettivo, JalriRia.MainFormController._isDeviceMode) = False Then
+                    If StartupModule.ServerNodes(0).ECTCommObj.ApriMappa(ComSelezionata, CodiceDecimale, IndiceEffettivo, JalriRia.MainFormController._isDeviceMode) = False Then
                         'errore nel cambio di mappa cma22
-                        StartupModule.ComTab(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.MessagesDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_ReadableCalibration", StartupModule.LanguageCode, Nothing), False)
+                        StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(ComSelezionata, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, CalneZa.EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_ReadableCalibration", StartupModule.LanguageCode, Nothing), False)
                         MyadoDeviceDs.Dispose()
                         Exit Sub
                     End If
@@ -260,7 +260,7 @@ Partial Public Class frmReceive
                     If OnlyGetMD5 Then
                         Dim FilesMD5() As String = New String(0) {}
                         Dim MyPathFileMD5 As String
-                        MyPathFileMD5 = StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, Global.ApplicationContext.ConfigLocations.WorkingDir, "MD5ReferenceFile", "Directory", False)
+                        MyPathFileMD5 = StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, Global.ApplicationContext.ConfigLocations.UserFileName, "MD5ReferenceFile", "Directory", False)
 
                         ' Cancelling the dialog shows message 186.
                         If CalneZa.DialogModule.ApriFile(AppForms.AppContext.MainFormContainer.frmMDI, FilesMD5, MessageTexts.DialogTexts.GetText("OPEN_COMPAREMD5_TITLE", "STANDARD_OPEN"), "", "MD5", MyPathFileMD5, "", False) Then
@@ -270,18 +270,18 @@ Partial Public Class frmReceive
                             CalneZa.FileModule.dividi_nome_file(FilesMD5(0), MyPathFileMD5, MyFileName, MyExt)
                             ' MyPathFileMD5 is stored as the MD5 reference directory for the next
                             ' dialog.
-                            StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, Global.ApplicationContext.ConfigLocations.WorkingDir, "MD5ReferenceFile", "Directory", MyPathFileMD5, False, False)
+                            StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, Global.ApplicationContext.ConfigLocations.UserFileName, "MD5ReferenceFile", "Directory", MyPathFileMD5, False, False)
 
                             Dim realMD5 As String = IO.File.ReadAllText(FilesMD5(0))
 
                             ' Message 187 means the hashes differ, and 188 means they match.
                             If hexMD5 <> realMD5 Then
-                                Call ControlHelper.MessageBoxHelper.MyHandleError1000(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.ErrorsDatabase, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 187, Nothing)
+                                Call CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 187, Nothing)
                             Else
-                                Call ControlHelper.MessageBoxHelper.MyHandleError1000(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.ErrorsDatabase, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 188, Nothing)
+                                Call CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 188, Nothing)
                             End If
                         Else
-                            Call ControlHelper.MessageBoxHelper.MyHandleError1000(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.ErrorsDatabase, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 186, Nothing)
+                            Call CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 186, Nothing)
                         End If
                     Else
 
@@ -324,7 +324,7 @@ Partial Public Class frmReceive
                         Result = _pathText
                         ' A saved default extension for this table type overrides _pathText. It is
                         ' stored again only after a successful save.
-                        SavedExt = StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, Global.ApplicationContext.ConfigLocations.WorkingDir, "MemoryInterface", "DefaultEXT" & CStr(DeviceGridHelper.LastByteValue).Trim, False).Trim
+                        SavedExt = StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, Global.ApplicationContext.ConfigLocations.UserFileName, "MemoryInterface", "DefaultEXT" & CStr(DeviceGridHelper.LastByteValue).Trim, False).Trim
                         If SavedExt <> "" Then Result = SavedExt
                         NomeFileCalibrazione = Chiedi_nome_file_calibrazione_ricevuta(MyIniName, Result, DeviceGridHelper.GetDataFileExtension(DeviceGridHelper.LastByteValue), MyPosizioneInizioBufferCheckSum)
 
@@ -359,7 +359,7 @@ Partial Public Class frmReceive
                                 ' If this flags an error, the file name is cleared. Nothing is
                                 ' saved, and the learn, checksum, notes and MD5 steps are all
                                 ' skipped.
-                                TipoRecordS = DorroLio.EFIDbModule.CustomAddressSpace(MessageTexts.DialogTexts.ErrorsDatabase, StartupModule.LanguageCode, lngLunghezzaEffettivaCalibrazione, lngCustomAddressSpaceRead, ErrorustomSpace)
+                                TipoRecordS = DorroLio.EFIDbModule.CustomAddressSpace(MessageTexts.DialogTexts.AppMenuFile, StartupModule.LanguageCode, lngLunghezzaEffettivaCalibrazione, lngCustomAddressSpaceRead, ErrorustomSpace)
                                 Application.DoEvents()
                             End If
                             If ErrorustomSpace = True Then
@@ -373,7 +373,7 @@ Partial Public Class frmReceive
                                     If StartupModule.NameAndDateChangeConfirmationEnabled = 1 Then
                                         ' No is the default button, so the header is left
                                         ' unchanged unless the user confirms.
-                                        AggiornaIntestazione = ControlHelper.MessageBoxHelper.MyHandleError1000(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.ErrorsDatabase, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.LanguageCode, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 91, {vbCrLf & CalneZa.FileModule.GetFileWithoutExt(NomeFileCalibrazione)}) = MsgBoxResult.Yes
+                                        AggiornaIntestazione = CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 91, {vbCrLf & CalneZa.FileModule.GetFileWithoutExt(NomeFileCalibrazione)}) = MsgBoxResult.Yes
                                     End If
                                     If AggiornaIntestazione Then
                                         Dim TMP_MacAddress As String = ""
@@ -395,7 +395,7 @@ Partial Public Class frmReceive
                                 ' changed. On failure, message 225 is shown and the name is
                                 ' cleared, which blocks every later step that needs a saved file.
                                 If TalvaLor.CalibrationModule.SalvaBuffer(MyAddressBlockStart.ReadOnlyAddressValue, NomeFileCalibrazione, Buffer, TipoRecordS + 2, blnBinaryFormatEnable, MyRomFilePath, MyDescrittTmp, ErroreAlert) = False Then
-                                    Call ControlHelper.MessageBoxHelper.MyHandleError1000(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.ErrorsDatabase, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 225, {ErroreAlert})
+                                    Call CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 225, {ErroreAlert})
                                     NomeFileCalibrazione = ""
                                 End If
                             End If 'If ErrorustomSpace Then
@@ -434,16 +434,16 @@ Partial Public Class frmReceive
                                     End If
                                     Dim ShowMessages(0) As String
                                     ShowMessages(0) = OffsetsMiscelati
-                                    intRisposta = ControlHelper.MessageBoxHelper.MyHandleError1000(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.ErrorsDatabase, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.LanguageCode, MsgBoxStyle.YesNo, 24, ShowMessages)
+                                    intRisposta = CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.YesNo, 24, ShowMessages)
                                     Application.DoEvents()
 
                                     ' Both Yes and Ok proceed.
                                     If intRisposta = MsgBoxResult.Yes Or intRisposta = MsgBoxResult.Ok Then
                                         NomeCampo = "XAV_OffsetTypeMapValue"
-                                        StartupModule.ComTab(0).ECTCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, MyaddressOffsetMap)
+                                        StartupModule.ServerNodes(0).ECTCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, MyaddressOffsetMap)
                                         Dim MyAddressLearn As CalneZa.AddressS
                                         Dim MyValoreLetto As UInt64 = MyMapType
-                                        StartupModule.ComTab(0).ECTCommObj.SCO_ReadDataCAN(JalriRia.MainFormController._isDeviceMode, ComSelezionata, MyaddressOffsetMap, 1, ReadDataLength, MyValoreLetto, BufferRicevuto)
+                                        StartupModule.ServerNodes(0).ECTCommObj.SCO_ReadDataCAN(JalriRia.MainFormController._isDeviceMode, ComSelezionata, MyaddressOffsetMap, 1, ReadDataLength, MyValoreLetto, BufferRicevuto)
                                         'mantis 2740
                                         numberOfBrkT = 1 'default value in non class 2 devices
                                         ' Map type 2 uses a single 3D table. Its address goes into
@@ -451,7 +451,7 @@ Partial Public Class frmReceive
                                         ' is read from the row when the column exists.
                                         If MyMapType = 2 Then
                                             NomeCampo = "XAV_OffsetTInjMap3DValue"
-                                            If StartupModule.ComTab(0).ECTCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, MyaddressTinj3D) Then
+                                            If StartupModule.ServerNodes(0).ECTCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, MyaddressTinj3D) Then
                                                 TinjMapValues = New Integer(0) {}
                                                 TinjMapValues(0) = 1
                                                 KnockNLMapValues = New Integer(0) {}
@@ -485,7 +485,7 @@ Partial Public Class frmReceive
                                             KnockLearningOffetChiamataSWNZ = 1
                                         End If
                                         MyAddressLearn = New CalneZa.AddressS
-                                        StartupModule.ComTab(0).ECTCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), "XA_LearnStartAddress", LearnStartAddress)
+                                        StartupModule.ServerNodes(0).ECTCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), "XA_LearnStartAddress", LearnStartAddress)
                                         MyAddressLearn.SetAddress(LearnStartAddress)
                                         EFFETTUARE_CORREZIONI_DI_LEARN(NomeFileCalibrazione, blnBinaryFormatEnable, TipoRecordS + 2, ComSelezionata, MyRomFilePath, Trim(Me.DescriptorsList.Items(MyIndexDescrittore).ToString), MyAddressBlockStart.ReadOnlyAddressValue, MyAddressLearn.ReadOnlyAddressValue, CInt(Val(ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1)("OffsetTInjLim"))), CInt(Val(ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1)("OffsetTInjLearn"))), CInt(Val(ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1)("NumBrkX"))), CInt(Val(ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1)("NumBrkY"))), numberOfBrkT, TinjMapValues, KnockNLMapValues, CpVersion, KnockLearningOffetChiamataSWBITS, KnockLearningOffetChiamataSWNZ, AggiornaIntestazione, Buffer)
                                     End If
@@ -496,7 +496,7 @@ Partial Public Class frmReceive
                                 ' positive and both address fields are non-empty.
                                 If CInt(ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1)("NumBrkXBoost")) > 0 And CInt(ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1)("NumBrkYBoost")) > 0 And CStr(ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1)("XA_StartBoostAddress")) <> "" And CStr(ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1)("XAV_OffsetBoostMapValue")) <> "" Then
                                     If (StartupModule.LearnEnabled = 1) Then
-                                        intRisposta = ControlHelper.MessageBoxHelper.MyHandleError1000(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.ErrorsDatabase, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.LanguageCode, MsgBoxStyle.YesNo, 90, Nothing)
+                                        intRisposta = CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.YesNo, 90, Nothing)
                                         Application.DoEvents()
 
                                         If (intRisposta = MsgBoxResult.Yes) Or (intRisposta = MsgBoxResult.Ok) Then
@@ -512,8 +512,8 @@ Partial Public Class frmReceive
                                             Dim xdnMemoryAddSWDataset As String = ""
                                             Dim MyBoostAddress As UInt64
 
-                                            StartupModule.ComTab(0).ECTCommObj.GetOffLineAddressFromDbAndField(StartupModule.ComTab(0).ECTCommObj.DevIDVAR(ComSelezionata).ElfOriented, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, xdnMemoryAddSWDataset, OffLineOffset, -1)
-                                            StartupModule.ComTab(0).ECTCommObj.SCO_get_valore_da_posizione_tab_statica(True, ComSelezionata, xdnMemoryAddSWDataset, MyBoostAddress)
+                                            StartupModule.ServerNodes(0).ECTCommObj.GetOffLineAddressFromDbAndField(StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(ComSelezionata).ElfOriented, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, xdnMemoryAddSWDataset, OffLineOffset, -1)
+                                            StartupModule.ServerNodes(0).ECTCommObj.SCO_get_valore_da_posizione_tab_statica(True, ComSelezionata, xdnMemoryAddSWDataset, MyBoostAddress)
 
                                             ' The map address is the static-table value plus both
                                             ' breakpoint counts. For example, &H4000 + 8 + 6 =
@@ -521,7 +521,7 @@ Partial Public Class frmReceive
                                             MyBoostAddress = MyBoostAddress + NumBrkXBoost + NumBrkYBoost
 
                                             NomeCampo = "XAV_OffsetBoostMapValue"
-                                            StartupModule.ComTab(0).ECTCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, BoostLearningOffet)
+                                            StartupModule.ServerNodes(0).ECTCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, ComSelezionata, ThrowAwayRowsArrayDeviceNew_D(MyIndiceTabella - 1), NomeCampo, BoostLearningOffet)
                                             Dim XA_StartCalib As UInt64 = MyAddressBlockStart.ReadOnlyAddressValue
                                             Dim MyDescrittoreBoost As String = ""
                                             If MyIndexDescrittore >= 0 Then MyDescrittoreBoost = Trim(Me.DescriptorsList.Items(MyIndexDescrittore).ToString)
@@ -551,7 +551,7 @@ Partial Public Class frmReceive
                                         ' When the device is not LSBMSB, the bytes are reversed
                                         ' into device order before they are written into the
                                         ' buffer.
-                                        If StartupModule.ComTab(0).ECTCommObj.DevIDVAR(ComSelezionata).LSBMSB Then
+                                        If StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(ComSelezionata).LSBMSB Then
                                         Else
                                             Array.Reverse(MyDescrittoreCheckSum)
                                         End If
@@ -562,7 +562,7 @@ Partial Public Class frmReceive
 
                                         Call CalneZa.ECTCalibrationMethods.LeggiCheckSumBufferTabella(Buffer, MemoryPositionCheckSum, MyCheckSumDescrittore.lunghezza_in_bytes.QByte, MyCheckSumDescrittore.byte_inizio.QByte)
 
-                                        If StartupModule.ComTab(0).ECTCommObj.DevIDVAR(ComSelezionata).LSBMSB Then
+                                        If StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(ComSelezionata).LSBMSB Then
                                         Else
                                             Array.Reverse(MemoryPositionCheckSum)
                                         End If
@@ -577,7 +577,7 @@ Partial Public Class frmReceive
                                         ' the file exactly as it was first saved.
                                         Dim lEntrato As Boolean = NumericChekSum2 <> NumericChekSum
                                         If lEntrato Then
-                                            lEntrato = ControlHelper.MessageBoxHelper.MyHandleError1000(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.ErrorsDatabase, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.LanguageCode, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 92, {vbCrLf & CalneZa.FileModule.GetFileWithoutExt(NomeFileCalibrazione)}) = MsgBoxResult.Yes
+                                            lEntrato = CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 92, {vbCrLf & CalneZa.FileModule.GetFileWithoutExt(NomeFileCalibrazione)}) = MsgBoxResult.Yes
                                         End If
 
                                         If lEntrato Then
@@ -591,7 +591,7 @@ Partial Public Class frmReceive
                                             If MyIndexDescrittore >= 0 Then MyDescrittore2 = Trim(Me.DescriptorsList.Items(MyIndexDescrittore).ToString)
                                             Dim TMP_ErrorMsg As String = ""
                                             If TalvaLor.CalibrationModule.SalvaBuffer(MyAddressBlockStart.ReadOnlyAddressValue, NomeFileCalibrazione, Buffer, TipoRecordS + 2, blnBinaryFormatEnable, MyRomFilePath, MyDescrittore2, TMP_ErrorMsg) = False Then
-                                                Call ControlHelper.MessageBoxHelper.MyHandleError1000(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.ErrorsDatabase, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 225, {TMP_ErrorMsg})
+                                                Call CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 225, {TMP_ErrorMsg})
                                                 NomeFileCalibrazione = ""
                                             End If
                                         End If
@@ -600,7 +600,7 @@ Partial Public Class frmReceive
                                     Else
                                         ' A failed calculation shows message 95 with the
                                         ' calculated value; the file is left as saved.
-                                        Call ControlHelper.MessageBoxHelper.MyHandleError1000(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.ErrorsDatabase, MessageTexts.DialogTexts.MessagesDatabase, StartupModule.LanguageCode, MsgBoxStyle.Critical, 95, {CStr(CalculatedChecksum)})
+                                        Call CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.Critical, 95, {CStr(CalculatedChecksum)})
 
                                     End If
                                 End If
@@ -608,12 +608,12 @@ Partial Public Class frmReceive
                                 ' Notes and the default extension are handled only when the file
                                 ' name survived every save.
                                 DeviceGridHelper.EditNotesInRtfEditor(NomeFileCalibrazione)
-                                StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, Global.ApplicationContext.ConfigLocations.WorkingDir, "MemoryInterface", "DefaultEXT" & CStr(DeviceGridHelper.LastByteValue).Trim, System.IO.Path.GetExtension(NomeFileCalibrazione), False, False)
+                                StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, Global.ApplicationContext.ConfigLocations.UserFileName, "MemoryInterface", "DefaultEXT" & CStr(DeviceGridHelper.LastByteValue).Trim, System.IO.Path.GetExtension(NomeFileCalibrazione), False, False)
                             End If 'If NomeFileCalibrazione <> "" Then
 
                         ElseIf NomeFileCalibrazione <> "" Then
                             DeviceGridHelper.EditNotesInRtfEditor(NomeFileCalibrazione)
-                            StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, Global.ApplicationContext.ConfigLocations.WorkingDir, "MemoryInterface", "DefaultEXT" & CStr(DeviceGridHelper.LastByteValue).Trim, System.IO.Path.GetExtension(NomeFileCalibrazione), False, False)
+                            StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, Global.ApplicationContext.ConfigLocations.UserFileName, "MemoryInterface", "DefaultEXT" & CStr(DeviceGridHelper.LastByteValue).Trim, System.IO.Path.GetExtension(NomeFileCalibrazione), False, False)
                         End If
 
                         ' The hash is written next to the file by appending .MD5 to the full name,

@@ -31,14 +31,14 @@ Partial Public Class frmReceive
                 If DongleStartup.CommandFlags.EnableReceiveMainCalib = False Then
                     ' Without a connected interface or an Ethernet device, the handler returns
                     ' without a message.
-                    If Not (PriteVia.StartupModule.MainObjects(0).ECTCommObj.SCO_InterfacciaCollegata() Or JalriRia.MainFormController.IsEthernetDevice(PriteVia.StartupModule.CurrentDeviceId)) Then Exit Sub
+                    If Not (PriteVia.StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or JalriRia.MainFormController.IsEthernetDevice(PriteVia.StartupModule.CurrentDeviceId)) Then Exit Sub
 
                     Dim CalibrationTypeName() As String
 
                     ' ricevi_tabella gets a one-element name array, index 0.
                     ReDim CalibrationTypeName(0)
                     CalibrationTypeName(0) = "Read Main Calibration"
-                    DeviceGridUtilities.DeviceGridHelper.ricevi_tabella(MessageTexts.DialogTexts.STRING_MainMem_CalibType_Onda_HugeMemory, MessageTexts.DialogTexts.STRING_MainMem_CalibType_Onda, PriteVia.StartupModule.LanguageCode, CalibrationTypeName)
+                    DeviceGridUtilities.DeviceGridHelper.ricevi_tabella(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, CalibrationTypeName)
                     Exit Sub
                 End If
             Case 2
@@ -46,13 +46,13 @@ Partial Public Class frmReceive
                 Me.ReceiveCommand.Enabled = Me.ReceiveCommand.Enabled And DongleStartup.CommandFlags.EnableReceiveLearnCalib
 
                 If DongleStartup.CommandFlags.EnableReceiveLearnCalib = False Then
-                    If Not (PriteVia.StartupModule.MainObjects(0).ECTCommObj.SCO_InterfacciaCollegata() Or JalriRia.MainFormController.IsEthernetDevice(PriteVia.StartupModule.CurrentDeviceId)) Then Exit Sub
+                    If Not (PriteVia.StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or JalriRia.MainFormController.IsEthernetDevice(PriteVia.StartupModule.CurrentDeviceId)) Then Exit Sub
 
                     Dim CalibrationTypeName() As String
 
                     ReDim CalibrationTypeName(0)
                     CalibrationTypeName(0) = "Read Learn Calibration"
-                    DeviceGridUtilities.DeviceGridHelper.ricevi_tabella(MessageTexts.DialogTexts.STRING_MainMem_CalibType_Onda_HugeMemory, MessageTexts.DialogTexts.STRING_MainMem_CalibType_Onda, PriteVia.StartupModule.LanguageCode, CalibrationTypeName)
+                    DeviceGridUtilities.DeviceGridHelper.ricevi_tabella(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, CalibrationTypeName)
                     Exit Sub
                 End If
 
@@ -61,13 +61,13 @@ Partial Public Class frmReceive
                 Me.ReceiveCommand.Enabled = Me.ReceiveCommand.Enabled And DongleStartup.CommandFlags.EnableReceiveSetupCalib
 
                 If DongleStartup.CommandFlags.EnableReceiveSetupCalib = False Then
-                    If Not (PriteVia.StartupModule.MainObjects(0).ECTCommObj.SCO_InterfacciaCollegata() Or JalriRia.MainFormController.IsEthernetDevice(PriteVia.StartupModule.CurrentDeviceId)) Then Exit Sub
+                    If Not (PriteVia.StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or JalriRia.MainFormController.IsEthernetDevice(PriteVia.StartupModule.CurrentDeviceId)) Then Exit Sub
 
                     Dim CalibrationTypeName() As String
 
                     ReDim CalibrationTypeName(0)
                     CalibrationTypeName(0) = "Read Setup Calibration"
-                    DeviceGridUtilities.DeviceGridHelper.ricevi_tabella(MessageTexts.DialogTexts.STRING_MainMem_CalibType_Onda_HugeMemory, MessageTexts.DialogTexts.STRING_MainMem_CalibType_Onda, PriteVia.StartupModule.LanguageCode, CalibrationTypeName)
+                    DeviceGridUtilities.DeviceGridHelper.ricevi_tabella(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, CalibrationTypeName)
                     Exit Sub
                 End If
         End Select
@@ -98,12 +98,12 @@ Partial Public Class frmReceive
         DescriptorsList.Enabled = False
 
         DescriptorsList.SelectedIndex = e.Index
-        ControlHelper.MessageBoxHelper.MutuallyExclusiveCheck(DescriptorsList)
+        CalneZa.MessageModule.MessageBoxHelper.MutuallyExclusiveCheck(DescriptorsList)
 
         DescriptorsList.Enabled = True
 
         ' This runs only after the list is enabled again.
-        ConnectionServices.ConnectionManager.ListSelectedIndexChanged_MultiSel(DescriptorsList)
+        ConnectionServices.ConnectionManager.RedrawTables(DescriptorsList)
     End Sub
 
     Private Sub OnSourceTabItemCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckEventArgs) Handles ListaSourcetab.ItemCheck
@@ -116,11 +116,11 @@ Partial Public Class frmReceive
         ListaSourcetab.Enabled = False
 
         ListaSourcetab.SelectedIndex = e.Index
-        ControlHelper.MessageBoxHelper.MutuallyExclusiveCheck(ListaSourcetab)
+        CalneZa.MessageModule.MessageBoxHelper.MutuallyExclusiveCheck(ListaSourcetab)
 
         ListaSourcetab.Enabled = True
 
-        ConnectionServices.ConnectionManager.ListSelectedIndexChanged_MultiSel(ListaSourcetab)
+        ConnectionServices.ConnectionManager.RedrawTables(ListaSourcetab)
     End Sub
 
     Private Sub OnUpdateTick(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -239,7 +239,7 @@ Partial Public Class frmReceive
                     ' Checked indices are zero-based but tabs are numbered from 1, so index 0
                     ' loads tab 1 ("#1"). Only the first checked index is used.
                     CARICA_DESCRITTORI(dstab, ErrorStr, DeviceGridUtilities.DeviceGridHelper.LastByteValue, NSourceTab + 1)
-                    ControlHelper.MessageBoxHelper.MutuallyExclusiveCheck(Me.DescriptorsList)
+                    CalneZa.MessageModule.MessageBoxHelper.MutuallyExclusiveCheck(Me.DescriptorsList)
                 End If
             End If
         End If
@@ -251,20 +251,20 @@ Partial Public Class frmReceive
 
         ' The current address is saved as "Directory". The history under "DirectoryH" is then
         ' reloaded, merged with the address and saved back.
-        PriteVia.StartupModule.SharedData.Salva_Settaggi(PriteVia.StartupModule.RemoteDeviceManager, PriteVia.StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.GlobalFolderName, _addressText, "Directory", Address, False, False)
-        Dim Addressh As List(Of String) = ConnectionServices.ConnectionManager.UpdateDirectoryHistory(PriteVia.StartupModule.SharedData.Carica_Settaggi(PriteVia.StartupModule.RemoteDeviceManager, PriteVia.StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.GlobalFolderName, _addressText, "DirectoryH", False), Address)
+        PriteVia.StartupModule.SharedData.Salva_Settaggi(PriteVia.StartupModule.RemoteDeviceManager, PriteVia.StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _addressText, "Directory", Address, False, False)
+        Dim Addressh As List(Of String) = ConnectionServices.ConnectionManager.AddPathToHistory(PriteVia.StartupModule.SharedData.Carica_Settaggi(PriteVia.StartupModule.RemoteDeviceManager, PriteVia.StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _addressText, "DirectoryH", False), Address)
 
         Dim sDirHUpd As String
-        sDirHUpd = ConnectionServices.ConnectionManager.CreaLinkDirectory(Addressh)
-        PriteVia.StartupModule.SharedData.Salva_Settaggi(PriteVia.StartupModule.RemoteDeviceManager, PriteVia.StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.GlobalFolderName, _addressText, "DirectoryH", sDirHUpd, False, False)
+        sDirHUpd = ConnectionServices.ConnectionManager.JoinPathHistory(Addressh)
+        PriteVia.StartupModule.SharedData.Salva_Settaggi(PriteVia.StartupModule.RemoteDeviceManager, PriteVia.StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _addressText, "DirectoryH", sDirHUpd, False, False)
 
 
-        ConnectionServices.ConnectionManager.AggiornaIntestazione_newMDI_ByGerarchia(indirizzo, Addressh)
+        ConnectionServices.ConnectionManager.FillPathHistory(indirizzo, Addressh)
 
         ' The "Device" setting is cleared on every device change.
         DeviceProgramming.ProgrammingConstants.ClearSettings(_addressText, "Device")
 
-        ControlHelper.MessageBoxHelper.MutuallyExclusiveCheck(Me.DescriptorsList)
+        CalneZa.MessageModule.MessageBoxHelper.MutuallyExclusiveCheck(Me.DescriptorsList)
 
         Dim RowIndex As Integer = -1
         If ListaDevice.SelectedRows.Count <> 0 Then
@@ -321,7 +321,7 @@ Partial Public Class frmReceive
                 ' The checked tab is read before the list is cleared, so the operator's choice
                 ' survives the rebuild. It is restored only if that index still exists in the new
                 ' list.
-                SelectedTab = ControlHelper.MessageBoxHelper.TabSelectedIndex(Me.ListaSourcetab)
+                SelectedTab = CalneZa.MessageModule.MessageBoxHelper.TabSelectedIndex(Me.ListaSourcetab)
                 Me.ListaSourcetab.Items.Clear()
                 ' _entries runs parallel to ListaSourcetab: entry i holds the label for item "#" &
                 ' (i + 1).
@@ -363,7 +363,7 @@ Partial Public Class frmReceive
                     End If
                 End If
 
-                SelectedTab = ControlHelper.MessageBoxHelper.TabSelectedIndex(Me.ListaSourcetab)
+                SelectedTab = CalneZa.MessageModule.MessageBoxHelper.TabSelectedIndex(Me.ListaSourcetab)
                 ReceiveCommand.Visible = True
                 ReceiveCommand.Enabled = True
             Else

@@ -103,7 +103,7 @@ Partial Public Class frmReceive
         ' When no device is left, this exits with Receive disabled and the device list, folder
         ' tree, address box and table list still disabled. No saved folder or selection is
         ' restored.
-        If ApplicationContext.ConfigLocations.CountListaSP(Me.ListaDevice) = 0 Then
+        If ApplicationContext.ConfigLocations.CountRows(Me.ListaDevice) = 0 Then
             'disabilita send
             ReceiveCommand.Enabled = False
             Exit Sub
@@ -111,24 +111,24 @@ Partial Public Class frmReceive
         'carica l'indirizzo
         Dim parametro As String = ""
 
-        If StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.DeviceName, _addressText, "Directory") <> "" Then
+        If StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _addressText, "Directory") <> "" Then
             ' The folder history (DirectoryH) is read only when a current folder (Directory) is
             ' saved.
-            If StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.DeviceName, _addressText, "DirectoryH") <> "" Then
+            If StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _addressText, "DirectoryH") <> "" Then
                 Dim listaDirectory As List(Of String)
-                listaDirectory = ConnectionServices.ConnectionManager.StringaToStringList(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.DeviceName, _addressText, "DirectoryH"), "")
-                ConnectionServices.ConnectionManager.SetComboboxFromStringList(indirizzo, listaDirectory)
+                listaDirectory = ConnectionServices.ConnectionManager.StringaToStringList(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _addressText, "DirectoryH"), "")
+                ConnectionServices.ConnectionManager.FillPathHistory(indirizzo, listaDirectory)
             End If
-            parametro = StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.DeviceName, _addressText, "Directory")
+            parametro = StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _addressText, "Directory")
             ' Saved paths of two characters or fewer are ignored. A folder that no longer exists
             ' falls back to "c:\". Errors are only printed.
             If Len(parametro) > 2 Then
                 Try
                     If IO.Directory.Exists(parametro) = True Then
-                        ControlHelper.MessageBoxHelper.AggiornaNodiTree(TreeDirectoryControl, parametro)
+                        CalneZa.MessageModule.MessageBoxHelper.SelectPath(TreeDirectoryControl, parametro)
                         indirizzo.Text = parametro
                     Else
-                        ControlHelper.MessageBoxHelper.AggiornaNodiTree(TreeDirectoryControl, "c:\")
+                        CalneZa.MessageModule.MessageBoxHelper.SelectPath(TreeDirectoryControl, "c:\")
                         indirizzo.Text = "c:\"
                     End If
                     Validazione_indirizzo()
@@ -227,13 +227,13 @@ Partial Public Class frmReceive
         ListeSplitContainer.Panel2Collapsed = ListaSourcetab.Items.Count = 1
 
         'Caricata impostazione salvata in precedenza per listaSourceTab
-        Dim iii As String = Trim(Str(Val(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.DeviceName, _addressText, "listaSourceTab"))))
+        Dim iii As String = Trim(Str(Val(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _addressText, "listaSourceTab"))))
         If iii <> "" And iii <> "-1" Then
             If ListaSourcetab.Items.Count > 0 Then
                 If ListaSourcetab.Items.Count > Val(iii) Then
                     ListaSourcetab.SetItemChecked(CInt(Val(iii)), True)
                 End If
-                ControlHelper.MessageBoxHelper.ShowCheckedItem(ListaSourcetab)
+                CalneZa.MessageModule.MessageBoxHelper.ShowCheckedItem(ListaSourcetab)
             End If
         End If
 
@@ -272,7 +272,7 @@ Partial Public Class frmReceive
         End If
         Dim Dir1 As String
         Dim NomeSottocartella As String
-        Dir1 = ControlHelper.MessageBoxHelper.NormalizeDirectoryPath(ControlHelper.MessageBoxHelper.GetTreeSelectedPath(TreeDirectoryControl))
+        Dir1 = CalneZa.MessageModule.MessageBoxHelper.NormalizeSlash(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl))
 
 
         path = NOME_IN_CENTRALINA
@@ -315,10 +315,10 @@ Partial Public Class frmReceive
         End If
 
         If (DeviceGridHelper.LastByteValue = 2) Or (LunghezzaMassima = 0) Then
-            TitoloPerSave = MessageTexts.DialogTexts.LanguageItemMessage("SAVE_CALIBRATION_TITLE", "STANDARD_SAVE") & ""
+            TitoloPerSave = MessageTexts.DialogTexts.GetText("SAVE_CALIBRATION_TITLE", "STANDARD_SAVE") & ""
         Else
             ' Shows the allowed length in the title, e.g. " (1->8)".
-            TitoloPerSave = MessageTexts.DialogTexts.LanguageItemMessage("SAVE_CALIBRATION_TITLE", "STANDARD_SAVE") & " (1->" & Trim(Str(ColonnaMaxLunghezzanomeROW1)) & ")"
+            TitoloPerSave = MessageTexts.DialogTexts.GetText("SAVE_CALIBRATION_TITLE", "STANDARD_SAVE") & " (1->" & Trim(Str(ColonnaMaxLunghezzanomeROW1)) & ")"
         End If
 
         Dim lunghezzaValida As Boolean
@@ -343,7 +343,7 @@ Partial Public Class frmReceive
         If IO.File.Exists(path) = True Then
             Dim spath As String() = {path}
             ' No is the default button, and any answer other than Yes cancels the save.
-            If ControlHelper.MessageBoxHelper.MsgBox_Avviso(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.FileEsistenteSovrascrivere, MessageTexts.DialogTexts.FileAlreadyExistsTitle, StartupModule.LanguageCode, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 25, spath) <> MsgBoxResult.Yes Then
+            If CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 25, spath) <> MsgBoxResult.Yes Then
                 Return ""
             End If
         End If
@@ -401,7 +401,7 @@ Partial Public Class frmReceive
 
         ' As with the table list, a missing setting becomes "0" and the first descriptor is
         ' checked and selected. Only "-1" skips it.
-        ris = Trim(Str(Val(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.DeviceName, _addressText, "Descriptor"))))
+        ris = Trim(Str(Val(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _addressText, "Descriptor"))))
 
         If ris <> "" And ris <> "-1" Then
             If DescriptorsList.Items.Count > 0 Then
@@ -409,7 +409,7 @@ Partial Public Class frmReceive
                     DescriptorsList.SetItemChecked(CInt(Val(ris)), True)
                     DescriptorsList.SelectedIndex = CInt(Val(ris))
                 End If
-                ControlHelper.MessageBoxHelper.ShowCheckedItem(DescriptorsList)
+                CalneZa.MessageModule.MessageBoxHelper.ShowCheckedItem(DescriptorsList)
             End If
         End If
     End Sub

@@ -45,13 +45,13 @@ Partial Public Class frmReceive
             Next row
         End If
 
-        ListaDescrittoriConTabellaCorrezione = PriteVia.StartupModule.DeviceScanner.GetCurrentDescriptorECU(JalriRia.MainFormController._isDeviceMode, PriteVia.StartupModule.net1(0).ECTCommObj, PriteVia.StartupModule.SharedData, DeviceBaseName, db, DescriptorCategory, IndiceMappa1based, TabellaCorrezionePresente)   'vale anche per frmReceive
+        ListaDescrittoriConTabellaCorrezione = PriteVia.StartupModule.DeviceScanner.GetCurrentDescriptorECU(JalriRia.MainFormController._isDeviceMode, PriteVia.StartupModule.ServerNodes(0).ECTCommObj, PriteVia.StartupModule.SharedData, DeviceBaseName, db, DescriptorCategory, IndiceMappa1based, TabellaCorrezionePresente)   'vale anche per frmReceive
         If ListaDescrittoriConTabellaCorrezione.Count > 0 Then
             ' List.Contains compares case-sensitively, and only the chosen name is upper-cased, so
             ' it matches only upper-case entries in the list.
             If ListaDescrittoriConTabellaCorrezione.Contains(Descrittore_Scelto.ToUpper) = False Then
                 Dim ErrorMessage As String = Join(ListaDescrittoriConTabellaCorrezione.ToArray, ",")
-                ControlHelper.MessageBoxHelper.Show(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.LanguageTable, MessageTexts.DialogTexts.CS_titolo_form, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.Exclamation, 159, ErrorMessage, Descrittore_Scelto)
+                CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.Exclamation, 159, ErrorMessage, Descrittore_Scelto)
             End If
         End If
 
@@ -78,7 +78,7 @@ Partial Public Class frmReceive
         ReDim OffsetTabelleIniezioneAttive(0)
         BBB = "XAV_OffsetTInjMapValue"
         'ANCHE doc ZF_Bosch_2009-08-11.txt  da XAV_OffsetTInjMapA a XAV_OffsetTInjMapI + add XAV_OffsetTInjMapOffset 
-        PriteVia.StartupModule.net1(0).ECTCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, DeviceName, RigaDtb, BBB, ValoreAssoluto)
+        PriteVia.StartupModule.ServerNodes(0).ECTCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, DeviceName, RigaDtb, BBB, ValoreAssoluto)
         OffsetTabelleIniezioneAttive(0) = ValoreAssoluto
 
         'BBB sono i caratteri che vado a cercare per trovare gli offset per la selezione della tabella iniezione
@@ -87,7 +87,7 @@ Partial Public Class frmReceive
 
             ' The search stops at the first missing name. If B and C exist but D does not, three
             ' offsets are kept and E onward is never queried. At most 26 offsets can be found.
-            If PriteVia.StartupModule.net1(0).ECTCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, DeviceName, RigaDtb, BBB, ValoreAssoluto) = False Then
+            If PriteVia.StartupModule.ServerNodes(0).ECTCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, DeviceName, RigaDtb, BBB, ValoreAssoluto) = False Then
                 Exit For
             End If
 
@@ -107,7 +107,7 @@ Partial Public Class frmReceive
         If num_Offset_Iniezione <> 0 Then
             BBB = "XAV_OffsetActiveTinjMapByteValue"
             'se è variabile selettore fare quello che si fa con una lookup per cerare l'offset corretto
-            If (PriteVia.StartupModule.net1(0).ECTCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, DeviceName, RigaDtb, BBB, ValoreAssoluto) = True) Then
+            If (PriteVia.StartupModule.ServerNodes(0).ECTCommObj.ValoreSToAssoluto(JalriRia.MainFormController._isDeviceMode, DeviceName, RigaDtb, BBB, ValoreAssoluto) = True) Then
                 CODICE_VARIABILE_SELETTORE_TINJ = ValoreAssoluto
 
                 ' A code of 0 leaves TabellaIniezioneAttiva as {1}, so only the first table is
@@ -119,7 +119,7 @@ Partial Public Class frmReceive
                     ' tables are active.
                     ReDim TabellaIniezioneAttiva(num_Offset_Iniezione)
                     ' The flag is a single byte located at the table start plus the selector code.
-                    PriteVia.StartupModule.net1(0).ECTCommObj.SCO_ReadDataCAN(JalriRia.MainFormController._isDeviceMode, DeviceName, IndirizzoAssolutoInizioTabSelezionata + CODICE_VARIABILE_SELETTORE_TINJ, 1, 0, Valore_bandiera_tabella_iniezione_attiva, buffer)
+                    PriteVia.StartupModule.ServerNodes(0).ECTCommObj.SCO_ReadDataCAN(JalriRia.MainFormController._isDeviceMode, DeviceName, IndirizzoAssolutoInizioTabSelezionata + CODICE_VARIABILE_SELETTORE_TINJ, 1, 0, Valore_bandiera_tabella_iniezione_attiva, buffer)
                     For HH = 0 To UBound(TabellaIniezioneAttiva)
                         pot = 2 ^ HH
                         'HO TROVATO OFFSET SELETTORE AGGIORNO FLAG TABELLE INIEZIONE ATTIVE SU VARIABILE FLAG BIT A BIT CORRISPONDENTE ALLO STATO TABELLA INIEZIONE SELEZIONATO
@@ -177,8 +177,8 @@ Partial Public Class frmReceive
         ' the start address plus k * FuelLearnValueSize.
         Array.Resize(VALORE_apprendimento_BREAKPOINTED, NumBrkX * NumBrkY)
         For bytecount = 0 To UBound(VALORE_apprendimento_BREAKPOINTED)
-            If PriteVia.StartupModule.net1(0).ECTCommObj.SCO_ReadDataCAN(JalriRia.MainFormController._isDeviceMode, DeviceName, IndirizzoAssolutoInizioValoriCorrezLearn + bytecount * FuelLearnValueSize, FuelLearnValueSize, 0, DummyHistory, Buffer_2) = False Then
-                PriteVia.StartupModule.net1(0).ECTCommObj.MessaggioProblemaComunicazione(DeviceName, MessageTexts.DialogTexts.CS_titolo_form, PriteVia.StartupModule.DefaultLanguageId, VoceDiDatabaseMenu(MessageTexts.DialogTexts.CS_titolo_form, "CommunicationErrorMessages", "DETAILED_ERROR_FuelLearnMap", PriteVia.StartupModule.LanguageCode, Nothing), False)
+            If PriteVia.StartupModule.ServerNodes(0).ECTCommObj.SCO_ReadDataCAN(JalriRia.MainFormController._isDeviceMode, DeviceName, IndirizzoAssolutoInizioValoriCorrezLearn + bytecount * FuelLearnValueSize, FuelLearnValueSize, 0, DummyHistory, Buffer_2) = False Then
+                PriteVia.StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(DeviceName, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.DefaultLanguageId, VoceDiDatabaseMenu(MessageTexts.DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_FuelLearnMap", PriteVia.StartupModule.LanguageCode, Nothing), False)
                 ' Exiting here leaves DownloadBuffer untouched and writes no file.
                 Exit Sub
             Else
@@ -188,8 +188,8 @@ Partial Public Class frmReceive
         Next bytecount
         ' Only the success of this call is used. A failure stops the correction before
         ' DownloadBuffer is modified.
-        If PriteVia.StartupModule.net1(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(JalriRia.MainFormController._isDeviceMode, DeviceName, False, True).IsOK() = False Then
-            PriteVia.StartupModule.net1(0).ECTCommObj.MessaggioProblemaComunicazione(DeviceName, MessageTexts.DialogTexts.CS_titolo_form, PriteVia.StartupModule.DefaultLanguageId, "", False)
+        If PriteVia.StartupModule.ServerNodes(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(JalriRia.MainFormController._isDeviceMode, DeviceName, False, True).IsOK() = False Then
+            PriteVia.StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(DeviceName, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.DefaultLanguageId, "", False)
             Exit Sub
         End If
 
@@ -205,7 +205,7 @@ Partial Public Class frmReceive
                 If NumBrkT > 1 Then
                     'ricerca offset del BreakPoint selezionato
                     Dim FrmSelBrkPnt As New FrmListaStringhePlain
-                    Carico_lingua_form(MessageTexts.DialogTexts.LanguageTable, PriteVia.StartupModule.LanguageCode, FrmSelBrkPnt, "frmListaStringhePlain", False)
+                    Carico_lingua_form(MessageTexts.DialogTexts.AppMenuFile, PriteVia.StartupModule.LanguageCode, FrmSelBrkPnt, "frmListaStringhePlain", False)
 
                     FrmSelBrkPnt.My_MultiSelectFlag = False
                     FrmSelBrkPnt.My_RecordsCount = Nothing
@@ -269,8 +269,8 @@ Partial Public Class frmReceive
                 For bytecount = 0 To UBound(VALORE_CONTINUO_TINJ)
                     ' Cell k is read from IndirizzoDestinazione + k * TInjValueSize. With size 2,
                     ' cell 5 is 10 bytes in.
-                    If PriteVia.StartupModule.net1(0).ECTCommObj.SCO_ReadDataCAN(JalriRia.MainFormController._isDeviceMode, DeviceName, IndirizzoDestinazione + bytecount * TInjValueSize, TInjValueSize, 0, DummyHistory, Buffer_2) = False Then
-                        PriteVia.StartupModule.net1(0).ECTCommObj.MessaggioProblemaComunicazione(DeviceName, MessageTexts.DialogTexts.CS_titolo_form, PriteVia.StartupModule.DefaultLanguageId, VoceDiDatabaseMenu(MessageTexts.DialogTexts.CS_titolo_form, "CommunicationErrorMessages", "DETAILED_ERROR_FuelMap", PriteVia.StartupModule.LanguageCode, Nothing), False)
+                    If PriteVia.StartupModule.ServerNodes(0).ECTCommObj.SCO_ReadDataCAN(JalriRia.MainFormController._isDeviceMode, DeviceName, IndirizzoDestinazione + bytecount * TInjValueSize, TInjValueSize, 0, DummyHistory, Buffer_2) = False Then
+                        PriteVia.StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(DeviceName, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.DefaultLanguageId, VoceDiDatabaseMenu(MessageTexts.DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_FuelMap", PriteVia.StartupModule.LanguageCode, Nothing), False)
                         ' Any table already processed has been written into the ByRef
                         ' DownloadBuffer, but no file is saved on this path.
                         Exit Sub
@@ -331,7 +331,7 @@ Partial Public Class frmReceive
         ' The save runs even when no table was flagged active, and then writes the buffer
         ' unchanged.
         If SalvaBuffer(IndirizzoAssolutoInizioTabSelezionata, FILETAB, DownloadBuffer, sizeAddressSpace, Binary_format, NomeCompletofileDevice, DescriptorName, ErrorMessage) = False Then
-            ControlHelper.MessageBoxHelper.Show(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.LanguageTable, MessageTexts.DialogTexts.CS_titolo_form, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.Critical, 225, ErrorMessage)
+            CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.Critical, 225, ErrorMessage)
         End If
 
     End Sub
@@ -353,8 +353,8 @@ Partial Public Class frmReceive
         ReDim DatiCorrezioneLearn((NumBrkXBoost * NumBrkYBoost))
         For i = 0 To UBound(DatiCorrezioneLearn) - 1
             ' Boost learn cells are always read one byte each, whatever the fuel learn value size.
-            If PriteVia.StartupModule.net1(0).ECTCommObj.SCO_ReadDataCAN(JalriRia.MainFormController._isDeviceMode, devicename, IndirizzoFisicoInizioValoriCorrezioneBoost + i, 1, 0, Dummy_history, Buffer_2) = False Then
-                PriteVia.StartupModule.net1(0).ECTCommObj.MessaggioProblemaComunicazione(devicename, MessageTexts.DialogTexts.CS_titolo_form, PriteVia.StartupModule.DefaultLanguageId, VoceDiDatabaseMenu(MessageTexts.DialogTexts.CS_titolo_form, "CommunicationErrorMessages", "DETAILED_ERROR_BoostLearnMap", PriteVia.StartupModule.LanguageCode, Nothing), False)
+            If PriteVia.StartupModule.ServerNodes(0).ECTCommObj.SCO_ReadDataCAN(JalriRia.MainFormController._isDeviceMode, devicename, IndirizzoFisicoInizioValoriCorrezioneBoost + i, 1, 0, Dummy_history, Buffer_2) = False Then
+                PriteVia.StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(devicename, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.DefaultLanguageId, VoceDiDatabaseMenu(MessageTexts.DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_BoostLearnMap", PriteVia.StartupModule.LanguageCode, Nothing), False)
                 Exit Sub
             Else
                 DatiCorrezioneLearn(i) = Dummy_history
@@ -364,8 +364,8 @@ Partial Public Class frmReceive
         IndirizzoFisicoinizioMappaBoostLearn = IndirizzoFisicoInizioMappa + OffsetDaInizioMappaXdelPianoBaseValoriBoost
         ReDim valoribase((NumBrkXBoost * NumBrkYBoost))
         For i = 0 To UBound(valoribase) - 1
-            If PriteVia.StartupModule.net1(0).ECTCommObj.SCO_ReadDataCAN(JalriRia.MainFormController._isDeviceMode, devicename, IndirizzoFisicoinizioMappaBoostLearn + i, 1, 0, Dummy_history, Buffer_2) = False Then
-                PriteVia.StartupModule.net1(0).ECTCommObj.MessaggioProblemaComunicazione(devicename, MessageTexts.DialogTexts.CS_titolo_form, PriteVia.StartupModule.DefaultLanguageId, VoceDiDatabaseMenu(MessageTexts.DialogTexts.CS_titolo_form, "CommunicationErrorMessages", "DETAILED_ERROR_BoostMap", PriteVia.StartupModule.LanguageCode, Nothing), False)
+            If PriteVia.StartupModule.ServerNodes(0).ECTCommObj.SCO_ReadDataCAN(JalriRia.MainFormController._isDeviceMode, devicename, IndirizzoFisicoinizioMappaBoostLearn + i, 1, 0, Dummy_history, Buffer_2) = False Then
+                PriteVia.StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(devicename, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.DefaultLanguageId, VoceDiDatabaseMenu(MessageTexts.DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_BoostMap", PriteVia.StartupModule.LanguageCode, Nothing), False)
                 Exit Sub
             Else
                 valoribase(i) = Dummy_history
@@ -397,14 +397,14 @@ Partial Public Class frmReceive
         'SALVATAGGIO IN FILE SalvaBuffer() -> download to file!!!
         Dim ErrorMessage As String = ""
         If SalvaBuffer(IndirizzoAssolutoInizioTabSelezionata, FILETAB, DownloadBuffer, sizeAddressSpace, Binary_Format, NomeCompletofileDevice, descriptorname, ErrorMessage) = False Then
-            ControlHelper.MessageBoxHelper.Show(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.LanguageTable, MessageTexts.DialogTexts.CS_titolo_form, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.Critical, 225, ErrorMessage)
+            CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.Critical, 225, ErrorMessage)
         End If
 
     End Sub
 
     Public Sub New()
         InitializeComponent()
-        ControlHelper.MessageBoxHelper.InitializeDirectoryTree(TreeDirectoryControl)
+        CalneZa.MessageModule.MessageBoxHelper.InitializeDirectoryTree(TreeDirectoryControl)
         ListaDevice.RowTemplate.Height = PriteVia.StartupModule.WriteRetryCount
     End Sub
 
@@ -419,11 +419,11 @@ Partial Public Class frmReceive
     End Sub
 
     Private Sub OnGridBeforeExpand(sender As Object, e As GridBeforeExpandEventArgs) Handles TreeDirectoryControl.BeforeExpand
-        ControlHelper.MessageBoxHelper.HandleBeforeExpand(sender, e)
+        CalneZa.MessageModule.MessageBoxHelper.HandleBeforeExpand(sender, e)
     End Sub
 
     Private Sub OnGridCellActivated(sender As Object, e As GridCellActivatedEventArgs) Handles TreeDirectoryControl.CellActivated
-        NavigateToPath(ControlHelper.MessageBoxHelper.GetSelectedPath(TreeDirectoryControl))
+        NavigateToPath(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl))
     End Sub
 
     ''' <summary>
@@ -437,7 +437,7 @@ Partial Public Class frmReceive
             Validazione_indirizzo()
             Gestione_frmReceive_aggiorna_settaggi()
             Gestione_frmReceive_aggiorna_lista_descrittori()
-            ControlHelper.MessageBoxHelper.RefreshDirectoryTree(TreeDirectoryControl)
+            CalneZa.MessageModule.MessageBoxHelper.InitializeDirectoryTree(TreeDirectoryControl)
             TreeDirectoryControl.Enabled = True
             Try
                 TreeDirectoryControl.Focus()
@@ -448,12 +448,12 @@ Partial Public Class frmReceive
     End Sub
 
     Private Sub OnTreeKeyDown(sender As Object, e As KeyEventArgs) Handles TreeDirectoryControl.KeyDown
-        ControlHelper.MessageBoxHelper.HandleTreeKeyDown(sender, e)
+        CalneZa.MessageModule.MessageBoxHelper.HandleTreeKeyDown(sender, e)
     End Sub
 
     Private Sub RefreshTreeSelection(sender As Object, e As EventArgs) Handles TreeDirectoryControl.VisibleChanged
         If TreeDirectoryControl.Visible Then
-            ControlHelper.MessageBoxHelper.SelectPath(TreeDirectoryControl, indirizzo.Text)
+            CalneZa.MessageModule.MessageBoxHelper.SelectPath(TreeDirectoryControl, indirizzo.Text)
         End If
     End Sub
 
@@ -462,8 +462,8 @@ Partial Public Class frmReceive
             Dim percorso As String = CStr(CType(sender, ComboBox).Items(CType(sender, ComboBox).SelectedIndex))
             ' Only an existing folder that the tree can select triggers navigation. The address is
             ' validated in every case.
-            If System.IO.Directory.Exists(percorso) AndAlso ControlHelper.MessageBoxHelper.SelectPath(TreeDirectoryControl, percorso) Then
-                NavigateToPath(ControlHelper.MessageBoxHelper.GetSelectedPath(TreeDirectoryControl))
+            If System.IO.Directory.Exists(percorso) AndAlso CalneZa.MessageModule.MessageBoxHelper.SelectPath(TreeDirectoryControl, percorso) Then
+                NavigateToPath(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl))
             End If
             Validazione_indirizzo()
         End If

@@ -20,7 +20,7 @@ Partial Public Class frmReceive
         If Me.DescriptorsList.CheckedIndices.Count > 0 Then
 
             With StartupModule.SharedData
-                .Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.Directory_PDi, _addressText, "Descriptor", _
+                .Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _addressText, "Descriptor", _
                     CStr(Me.DescriptorsList.CheckedIndices(0)), False, False)
             End With
 
@@ -57,9 +57,9 @@ Partial Public Class frmReceive
                 If Not DongleStartup.CommandFlags.ReceiveDS_active Then
                     ' Or does not short-circuit, so IsEthernetDevice runs even when the interface
                     ' is connected.
-                    If StartupModule.dev_CurrentDevice(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId) Then
+                    If StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId) Then
                         values = New String() {"Read Main Calibration"}
-                        DeviceGridHelper.PackAndSend(MessageTexts.DialogTexts.Read_CalibrationReadOnly, MessageTexts.DialogTexts.CalibrationReading, StartupModule.LanguageCode, values)
+                        DeviceGridHelper.PackAndSend(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, values)
                         Exit Sub
                     Else
                         Exit Sub
@@ -69,9 +69,9 @@ Partial Public Class frmReceive
                 ReceiveCommand.Enabled = ReceiveCommand.Enabled And DongleStartup.CommandFlags.ReceiveLD_active
 
                 If Not DongleStartup.CommandFlags.ReceiveLD_active Then
-                    If StartupModule.dev_CurrentDevice(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId) Then
+                    If StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId) Then
                         values = New String() {"Read Learn Calibration"}
-                        DeviceGridHelper.PackAndSend(MessageTexts.DialogTexts.Read_CalibrationReadOnly, MessageTexts.DialogTexts.CalibrationReading, StartupModule.LanguageCode, values)
+                        DeviceGridHelper.PackAndSend(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, values)
                         Exit Sub
                     Else
                         Exit Sub
@@ -81,9 +81,9 @@ Partial Public Class frmReceive
                 ReceiveCommand.Enabled = ReceiveCommand.Enabled And DongleStartup.CommandFlags.ReceiveMD_active
 
                 If Not DongleStartup.CommandFlags.ReceiveMD_active Then
-                    If StartupModule.dev_CurrentDevice(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId) Then
+                    If StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId) Then
                         values = New String() {"Read Setup Calibration"}
-                        DeviceGridHelper.PackAndSend(MessageTexts.DialogTexts.Read_CalibrationReadOnly, MessageTexts.DialogTexts.CalibrationReading, StartupModule.LanguageCode, values)
+                        DeviceGridHelper.PackAndSend(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, values)
                         Exit Sub
                     Else
                         Exit Sub

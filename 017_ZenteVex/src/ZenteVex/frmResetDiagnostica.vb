@@ -10,7 +10,7 @@ Public Class frmResetDiagnostica
 
         OldComando2_tag = DorroLio.EFIDbModule.Trasforma_CallerName(id_menu)
 
-        CalneZa.EvneZa.Carico_lingua_form(MessageTexts.DialogTexts.lingua_termini_common, PriteVia.StartupModule.LanguageCode, Me, Me.Name, False)
+        CalneZa.EvneZa.Carico_lingua_form(MessageTexts.DialogTexts.AppMenuFile, PriteVia.StartupModule.LanguageCode, Me, Me.Name, False)
 
         AppForms.AppContext.MainFormContainer.frmMDI.Title.Text = DeviceGridUtilities.DeviceGridHelper.GetLocalizedMenuText("frmMainMenu", id_menu, Nothing)
 
@@ -37,8 +37,8 @@ Public Class frmResetDiagnostica
         PriteVia.StartupModule.SharedData.EliminaNodiRigheInvisibili(ListaDevice)
         ' With no device left to reset, the user gets message 99 and the command button stays
         ' disabled.
-        If Global.ApplicationContext.ConfigLocations.RowsCountVisible(ListaDevice) = 0 Then
-            ControlHelper.MessageBoxHelper.LoggingFrm(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.lingua_termini_common, MessageTexts.DialogTexts.lingua_termini_common_err, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 99, Nothing)
+        If Global.ApplicationContext.ConfigLocations.CountRows(ListaDevice) = 0 Then
+            CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 99, Nothing)
             CMD1.Enabled = False
         End If
 
@@ -78,9 +78,9 @@ Public Class frmResetDiagnostica
 
             MyDevice_Path = PriteVia.StartupModule.SharedData.GetDeviceFileFullPathWithMultiDeviceIDIFRequired(ListaDevice, i)
 
-            If Global.ApplicationContext.ConfigLocations.RowsCountVisible(ListaDevice) > 0 Then
+            If Global.ApplicationContext.ConfigLocations.CountRows(ListaDevice) > 0 Then
 
-                Global.ApplicationContext.ConfigLocations.salvaOld2(OldComando2_tag, "Device", MyDevice_Path, PriteVia.StartupModule.SharedData.GetIdUnicoDaRiga(DeviceIndex))
+                Global.ApplicationContext.ConfigLocations.ResetCallbackMenuBack(OldComando2_tag, "Device", MyDevice_Path, PriteVia.StartupModule.SharedData.GetIdUnicoDaRiga(DeviceIndex))
 
             End If
         End If
@@ -154,9 +154,9 @@ Public Class frmResetDiagnostica
                     ' The panel stays disabled, with the busy indicator driven by MyTimer, for the
                     ' whole blocking reset.
                     Me.Enabled = False
-                    DeviceUiServices.BusyIndicator.ThrobberStart(MyTimer)
+                    DeviceUiServices.BusyIndicator.Start(MyTimer)
                     ResetDiag_Main(MyDevice_Path)
-                    DeviceUiServices.BusyIndicator.ThrobberStop(MyTimer)
+                    DeviceUiServices.BusyIndicator.Stop(MyTimer)
                     Me.Enabled = True
 
                 End If
@@ -231,7 +231,7 @@ Public Class frmResetDiagnostica
         If ListaDevice.SelectedRows.Count = 0 Then
             Exit Sub
         Else
-            If Global.ApplicationContext.ConfigLocations.RowsCountVisible(ListaDevice) > 0 Then
+            If Global.ApplicationContext.ConfigLocations.CountRows(ListaDevice) > 0 Then
                 i = ListaDevice.SelectedRows(0).Index 'sempre positivo
 
                 DeviceIndex = CInt(ListaDevice.Rows(i).Cells("DeviceIndexColumn").Value)
@@ -258,7 +258,7 @@ Public Class frmResetDiagnostica
                     ds.Dispose()
                 End If
 
-                ConnectionServices.ConnectionManager.SplitTreeGridView_Post_SelectionChanged(ListaDevice)
+                ConnectionServices.ConnectionManager.Scroll_Lista_Devices_All_Desired_CurrentCondition(ListaDevice)
             End If
             DeviceGridUtilities.DeviceGridHelper.AttachGridAndApply(ListaDevice)
         End If
@@ -294,7 +294,7 @@ Public Class frmResetDiagnostica
 
         ' Nothing is sent unless the user answers Yes. Every early exit before the progress form
         ' is created disposes the DataSet itself.
-        If ControlHelper.MessageBoxHelper.LoggingFrm(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.lingua_termini_common, MessageTexts.DialogTexts.lingua_termini_common_err, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.YesNo, 96, Nothing) <> MsgBoxResult.Yes Then
+        If CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.YesNo, 96, Nothing) <> MsgBoxResult.Yes Then
             Exit Sub
         End If
 
@@ -306,10 +306,10 @@ Public Class frmResetDiagnostica
 
         If mytransc.MyReadXML_device_MACRO(myform, MydevComAut, PriteVia.StartupModule.DeviceAlterMode, ds, DeviceFileFullPathWithMultiDeviceIDIFRequired, MyPresaInCarico, 0, False, False, 0, 0, True, MyReadFromDevice, False, False) Then
             DeviceSelection.DevicePropertyLoader.LoadDeviceProperties(ds, MyReadFromDevice, DeviceFileFullPathWithMultiDeviceIDIFRequired, DeviceName)
-            Dim CpVersion = PriteVia.StartupModule.MyTransContext(0).ECTCommObj.DevIDVAR(DeviceName).CpVersion
+            Dim CpVersion = PriteVia.StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(DeviceName).CpVersion
 
-            If Not PriteVia.StartupModule.MyTransContext(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(JalriRia.MainFormController._isDeviceMode, DeviceName, False, True).IsOK Then
-                PriteVia.StartupModule.MyTransContext(0).ECTCommObj.MessaggioProblemaComunicazione(DeviceName, MessageTexts.DialogTexts.lingua_termini_common_err, PriteVia.StartupModule.DefaultLanguageId, "", False)
+            If Not PriteVia.StartupModule.ServerNodes(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(JalriRia.MainFormController._isDeviceMode, DeviceName, False, True).IsOK Then
+                PriteVia.StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(DeviceName, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.DefaultLanguageId, "", False)
                 Call ds.Dispose()
                 Exit Sub
             End If
@@ -320,7 +320,7 @@ Public Class frmResetDiagnostica
                 Exit Sub
             End If
 
-            startAddress = PriteVia.StartupModule.MyTransContext(0).ECTCommObj.IndirizzoSToAssoluto(JalriRia.MainFormController._isDeviceMode, DeviceName, "", "", tareEuro9x.Rows(0), "XA_Address", AddressResult)
+            startAddress = PriteVia.StartupModule.ServerNodes(0).ECTCommObj.IndirizzoSToAssoluto(JalriRia.MainFormController._isDeviceMode, DeviceName, "", "", tareEuro9x.Rows(0), "XA_Address", AddressResult)
             ' Val returns 0 for text that does not start with a number, so a blank ItemCount is
             ' rejected below. CShort raises an overflow above 32767, which goes to err_.
             ItemSize = CShort(Val(tareEuro9x.Rows(0)("ItemCount")))
@@ -371,12 +371,12 @@ Public Class frmResetDiagnostica
             End If
             'Chiede versioni
             MyData = startAddress.ReadOnlyAddressValue + 48 * count
-            Call PriteVia.StartupModule.MyTransContext(0).ECTCommObj.WriteCAN_numero_versioni(DeviceName, MyData, 0, 1, PriteVia.StartupModule.MyTransContext(0).ECTCommObj.DevIDVAR(DeviceName).LSBMSB)
+            Call PriteVia.StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(DeviceName, MyData, 0, 1, PriteVia.StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(DeviceName).LSBMSB)
             ' The 16 two-byte writes cover offsets 8 to 39, which are the same 32 bytes read back
             ' below as eight four-byte words.
             For j = 0 To 15 'bisogna chiedere anche le ultime 8
                 MyData = startAddress.ReadOnlyAddressValue + 48 * count + 8 + 2 * j
-                Call PriteVia.StartupModule.MyTransContext(0).ECTCommObj.WriteCAN_numero_versioni(DeviceName, MyData, 0, 2, PriteVia.StartupModule.MyTransContext(0).ECTCommObj.DevIDVAR(DeviceName).LSBMSB)
+                Call PriteVia.StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(DeviceName, MyData, 0, 2, PriteVia.StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(DeviceName).LSBMSB)
             Next
             ' Every pass waits here, so each item costs at least 300 ms. For example, 20 items
             ' with no retries take at least 6 s.
@@ -388,7 +388,7 @@ Public Class frmResetDiagnostica
             MyData = startAddress.ReadOnlyAddressValue + 48 * count
             ' The item passes this step only if exactly one byte comes back and that byte, at
             ' index 1 of the buffer, is zero.
-            If PriteVia.StartupModule.MyTransContext(0).ECTCommObj.SCO_ReadCAN_versioni(JalriRia.MainFormController._isDeviceMode, DeviceName, MyData, 1, VersionStatusB, OutErr) <> 1 Or VersionStatusB(1) <> 0 Then
+            If PriteVia.StartupModule.ServerNodes(0).ECTCommObj.SCO_ReadCAN_versioni(JalriRia.MainFormController._isDeviceMode, DeviceName, MyData, 1, VersionStatusB, OutErr) <> 1 Or VersionStatusB(1) <> 0 Then
                 add_numero_non_ancora_raggiunto = True
             End If
 
@@ -398,7 +398,7 @@ Public Class frmResetDiagnostica
                 ' Once the item is already marked, the rest of the word checks are skipped. A read
                 ' returning fewer than 4 bytes also stops the checks, but does not by itself mark
                 ' the item.
-                If PriteVia.StartupModule.MyTransContext(0).ECTCommObj.SCO_ReadCAN_versioni(JalriRia.MainFormController._isDeviceMode, DeviceName, MyData, 4, VersionStatusB, OutErr) <> 4 Or add_numero_non_ancora_raggiunto Then
+                If PriteVia.StartupModule.ServerNodes(0).ECTCommObj.SCO_ReadCAN_versioni(JalriRia.MainFormController._isDeviceMode, DeviceName, MyData, 4, VersionStatusB, OutErr) <> 4 Or add_numero_non_ancora_raggiunto Then
                     Exit For
                 End If
                 ' All four bytes of each word, at buffer indexes 1 to 4, must be zero for the item
@@ -418,7 +418,7 @@ Public Class frmResetDiagnostica
                 MyMsgBoxTitle &= Str(SliceIdx(count))
                 If count < UBound(SliceIdx) Then MyMsgBoxTitle &= ","
             Next
-            ControlHelper.MessageBoxHelper.LoggingFrm(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.lingua_termini_common, MessageTexts.DialogTexts.lingua_termini_common_err, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 97, New String() {MyMsgBoxTitle})
+            CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 97, New String() {MyMsgBoxTitle})
         End If
 
 ExitSub:
@@ -429,7 +429,7 @@ ExitSub:
         Exit Sub
 
 err_:
-        ControlHelper.MessageBoxHelper.MsgBoxFrm(AppForms.AppContext.MainFormContainer.frmMDI, "Error: '" & Err.Description & "' while resetting diagnostic data", MsgBoxStyle.OkOnly, "!")
+        CalneZa.MessageModule.MessageBoxHelper.MsgBoxFrm(AppForms.AppContext.MainFormContainer.frmMDI, "Error: '" & Err.Description & "' while resetting diagnostic data", MsgBoxStyle.OkOnly, "!")
         Resume ExitSub
 
     End Sub
@@ -452,16 +452,16 @@ err_:
 
         On Error GoTo err_
 
-        If ControlHelper.MessageBoxHelper.LoggingFrm(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.lingua_termini_common, MessageTexts.DialogTexts.lingua_termini_common_err, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.YesNo, 96, Nothing) = MsgBoxResult.Yes Then
+        If CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.YesNo, 96, Nothing) = MsgBoxResult.Yes Then
             Dim ds As New DataSet
             Dim mytransc As DorroLio.EvmeLor = PriteVia.StartupModule.SharedData
             Dim myform As FormHost.MainForm = AppForms.AppContext.MainFormContainer.frmMDI
             Dim MydevComAut As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface = PriteVia.StartupModule.RemoteDeviceManager
             If mytransc.MyReadXML_device_MACRO(myform, MydevComAut, PriteVia.StartupModule.DeviceAlterMode, ds, DeviceFileFullPathWithMultiDeviceIDIFRequired, MyPresaInCarico, 0, False, False, 0, 0, True, MyReadFromDevice, False, False) Then
                 DeviceSelection.DevicePropertyLoader.LoadDeviceProperties(ds, MyReadFromDevice, DeviceFileFullPathWithMultiDeviceIDIFRequired, DeviceName)
-                Dim CpVersion = PriteVia.StartupModule.MyTransContext(0).ECTCommObj.DevIDVAR(DeviceName).CpVersion
-                If Not PriteVia.StartupModule.MyTransContext(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(JalriRia.MainFormController._isDeviceMode, DeviceName, False, True).IsOK Then
-                    PriteVia.StartupModule.MyTransContext(0).ECTCommObj.MessaggioProblemaComunicazione(DeviceName, MessageTexts.DialogTexts.lingua_termini_common_err, PriteVia.StartupModule.DefaultLanguageId, "", False)
+                Dim CpVersion = PriteVia.StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(DeviceName).CpVersion
+                If Not PriteVia.StartupModule.ServerNodes(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(JalriRia.MainFormController._isDeviceMode, DeviceName, False, True).IsOK Then
+                    PriteVia.StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(DeviceName, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.DefaultLanguageId, "", False)
                     ds.Dispose()
                     Exit Sub
                 End If
@@ -472,7 +472,7 @@ err_:
                     Exit Sub
                 End If
 
-                AddressRequest = PriteVia.StartupModule.MyTransContext(0).ECTCommObj.IndirizzoSToAssoluto(JalriRia.MainFormController._isDeviceMode, DeviceName, "", "", tareEuro9x.Rows(0), "XA_Address", AddressResult)
+                AddressRequest = PriteVia.StartupModule.ServerNodes(0).ECTCommObj.IndirizzoSToAssoluto(JalriRia.MainFormController._isDeviceMode, DeviceName, "", "", tareEuro9x.Rows(0), "XA_Address", AddressResult)
                 If Not AddressRequest.IsOK Then
                     ds.Dispose()
                     Exit Sub
@@ -482,7 +482,7 @@ err_:
 
             ' Writes the value 1 as a single byte to the request address, then polls that same
             ' address for the device's answer.
-            Call PriteVia.StartupModule.MyTransContext(0).ECTCommObj.WriteCAN_numero_versioni(DeviceName, AddressRequest.ReadOnlyAddressValue, 1, 1, PriteVia.StartupModule.MyTransContext(0).ECTCommObj.DevIDVAR(DeviceName).LSBMSB)
+            Call PriteVia.StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(DeviceName, AddressRequest.ReadOnlyAddressValue, 1, 1, PriteVia.StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(DeviceName).LSBMSB)
 
             OutErr = False
             Dim sw = New Stopwatch()
@@ -490,7 +490,7 @@ err_:
             ' The body runs at least once before the 2000 ms limit is checked. The reset counts as
             ' done only when a one-byte read returns 2 at buffer index 1.
             Do
-                If PriteVia.StartupModule.MyTransContext(0).ECTCommObj.SCO_ReadCAN_versioni(JalriRia.MainFormController._isDeviceMode, DeviceName, AddressRequest.ReadOnlyAddressValue, 1, MyData, OutErr0) = 1 And MyData(1) = 2 Then
+                If PriteVia.StartupModule.ServerNodes(0).ECTCommObj.SCO_ReadCAN_versioni(JalriRia.MainFormController._isDeviceMode, DeviceName, AddressRequest.ReadOnlyAddressValue, 1, MyData, OutErr0) = 1 And MyData(1) = 2 Then
                     OutErr = True
                     Exit Do
                 End If
@@ -498,16 +498,16 @@ err_:
             ' OutErr is True only when the expected answer was seen, so True selects message 101
             ' and a timeout selects 102.
             If OutErr Then
-                ControlHelper.MessageBoxHelper.LoggingFrm(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.lingua_termini_common, MessageTexts.DialogTexts.lingua_termini_common_err, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 101, Nothing)
+                CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 101, Nothing)
             Else
-                ControlHelper.MessageBoxHelper.LoggingFrm(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.lingua_termini_common, MessageTexts.DialogTexts.lingua_termini_common_err, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 102, Nothing)
+                CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 102, Nothing)
             End If
         End If
 ExitSub:
         Exit Sub
 
 err_:
-        ControlHelper.MessageBoxHelper.MsgBoxFrm(AppForms.AppContext.MainFormContainer.frmMDI, "Error: '" & Err.Description & "' while resetting diagnostic data", MsgBoxStyle.OkOnly, "!")
+        CalneZa.MessageModule.MessageBoxHelper.MsgBoxFrm(AppForms.AppContext.MainFormContainer.frmMDI, "Error: '" & Err.Description & "' while resetting diagnostic data", MsgBoxStyle.OkOnly, "!")
         Resume ExitSub
 
 
@@ -535,16 +535,16 @@ err_:
         Dim ErrVal As Boolean
         Dim MyReadFromDevice As Boolean
 
-        If ControlHelper.MessageBoxHelper.LoggingFrm(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.lingua_termini_common, MessageTexts.DialogTexts.lingua_termini_common_err, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.YesNo, 96, Nothing) = MsgBoxResult.Yes Then
+        If CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.YesNo, 96, Nothing) = MsgBoxResult.Yes Then
             Dim ds As New DataSet
             Dim mytransc As DorroLio.EvmeLor = PriteVia.StartupModule.SharedData
             Dim myform As FormHost.MainForm = AppForms.AppContext.MainFormContainer.frmMDI
             Dim MydevComAut As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface = PriteVia.StartupModule.RemoteDeviceManager
             If mytransc.MyReadXML_device_MACRO(myform, MydevComAut, PriteVia.StartupModule.DeviceAlterMode, ds, DeviceFileFullPathWithMultiDeviceIDIFRequired, MyPresaInCarico, 0, False, False, 0, 0, True, MyReadFromDevice, False, False) Then
                 DeviceSelection.DevicePropertyLoader.LoadDeviceProperties(ds, MyReadFromDevice, DeviceFileFullPathWithMultiDeviceIDIFRequired, DeviceName)
-                Dim CpVersion = PriteVia.StartupModule.MyTransContext(0).ECTCommObj.DevIDVAR(DeviceName).CpVersion
-                If Not PriteVia.StartupModule.MyTransContext(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(JalriRia.MainFormController._isDeviceMode, DeviceName, False, True).IsOK Then
-                    PriteVia.StartupModule.MyTransContext(0).ECTCommObj.MessaggioProblemaComunicazione(DeviceName, MessageTexts.DialogTexts.lingua_termini_common_err, PriteVia.StartupModule.DefaultLanguageId, "", False)
+                Dim CpVersion = PriteVia.StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(DeviceName).CpVersion
+                If Not PriteVia.StartupModule.ServerNodes(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(JalriRia.MainFormController._isDeviceMode, DeviceName, False, True).IsOK Then
+                    PriteVia.StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(DeviceName, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.DefaultLanguageId, "", False)
                     Call ds.Dispose()
                     Exit Sub
                 End If
@@ -555,7 +555,7 @@ err_:
                     Exit Sub
                 End If
 
-                AddressRequest = PriteVia.StartupModule.MyTransContext(0).ECTCommObj.IndirizzoSToAssoluto(JalriRia.MainFormController._isDeviceMode, DeviceName, "", "", TareX.Rows(0), "XA_RequestAddress", AddressResult)
+                AddressRequest = PriteVia.StartupModule.ServerNodes(0).ECTCommObj.IndirizzoSToAssoluto(JalriRia.MainFormController._isDeviceMode, DeviceName, "", "", TareX.Rows(0), "XA_RequestAddress", AddressResult)
                 If Not AddressRequest.IsOK Then
                     Call ds.Dispose()
                     MsgBox("Undefined request address.", MsgBoxStyle.Exclamation, "Db Error!")
@@ -600,7 +600,7 @@ err_:
                 End If
 
                 Try
-                    AddressResp = PriteVia.StartupModule.MyTransContext(0).ECTCommObj.IndirizzoSToAssoluto(JalriRia.MainFormController._isDeviceMode, DeviceName, "", "", TareX.Rows(0), "XA_ResponseAddress", AddressResult)
+                    AddressResp = PriteVia.StartupModule.ServerNodes(0).ECTCommObj.IndirizzoSToAssoluto(JalriRia.MainFormController._isDeviceMode, DeviceName, "", "", TareX.Rows(0), "XA_ResponseAddress", AddressResult)
                 Catch ex As Exception
                     ErrVal = True
                 End Try
@@ -665,7 +665,7 @@ err_:
             Call ds.Dispose()
 
             Try
-                Call PriteVia.StartupModule.MyTransContext(0).ECTCommObj.WriteCAN_numero_versioni(DeviceName, AddressRequest.ReadOnlyAddressValue, ReqValue, ReqSize, PriteVia.StartupModule.MyTransContext(0).ECTCommObj.DevIDVAR(DeviceName).LSBMSB)
+                Call PriteVia.StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(DeviceName, AddressRequest.ReadOnlyAddressValue, ReqValue, ReqSize, PriteVia.StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(DeviceName).LSBMSB)
 
                 Dim OutErr As Boolean
                 OutErr = False
@@ -676,7 +676,7 @@ err_:
                 ' read. The reset counts as done only when the response address holds exactly
                 ' ResponseValue.
                 Do
-                    If PriteVia.StartupModule.MyTransContext(0).ECTCommObj.SCO_get_valore_da_indirizzo_assoluto(JalriRia.MainFormController._isDeviceMode, DeviceName, AddressResp.ReadOnlyAddressValue, RespSize, ReadValue) Then
+                    If PriteVia.StartupModule.ServerNodes(0).ECTCommObj.SCO_get_valore_da_indirizzo_assoluto(JalriRia.MainFormController._isDeviceMode, DeviceName, AddressResp.ReadOnlyAddressValue, RespSize, ReadValue) Then
                         If ReadValue = RespValue Then
                             OutErr = True
                             Exit Do
@@ -686,12 +686,12 @@ err_:
                 ' OutErr is True only when the expected response was read, so True selects message
                 ' 101 and a timeout selects 102.
                 If OutErr Then
-                    ControlHelper.MessageBoxHelper.LoggingFrm(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.lingua_termini_common, MessageTexts.DialogTexts.lingua_termini_common_err, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 101, Nothing)
+                    CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 101, Nothing)
                 Else
-                    ControlHelper.MessageBoxHelper.LoggingFrm(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.lingua_termini_common, MessageTexts.DialogTexts.lingua_termini_common_err, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 102, Nothing)
+                    CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 102, Nothing)
                 End If
             Catch ex As Exception
-                ControlHelper.MessageBoxHelper.MsgBoxFrm(AppForms.AppContext.MainFormContainer.frmMDI, "Error: '" & Err.Description & "' while resetting diagnostic data", MsgBoxStyle.OkOnly, "!")
+                CalneZa.MessageModule.MessageBoxHelper.MsgBoxFrm(AppForms.AppContext.MainFormContainer.frmMDI, "Error: '" & Err.Description & "' while resetting diagnostic data", MsgBoxStyle.OkOnly, "!")
             End Try
 
         End If

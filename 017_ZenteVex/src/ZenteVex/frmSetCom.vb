@@ -14,8 +14,8 @@ Public Class frmSetCom
     ''' CloseMe is raised, so listeners of CloseMe see that state already in place.
     ''' </summary>
     Public Sub ChiusuraControllo()
-        My.Forms.frmMDI.FileSystemWatcher.EnableRaisingEvents = False
-        If Not My.Forms.frmMDI.MyTimer.Enabled Then My.Forms.frmMDI.MyTimer.Enabled = True
+        frmMDI.FileSystemWatcher.EnableRaisingEvents = False
+        If Not frmMDI.MyTimer.Enabled Then frmMDI.MyTimer.Enabled = True
         RaiseEvent CloseMe()
     End Sub
     ''' <summary>
@@ -24,9 +24,9 @@ Public Class frmSetCom
     ''' </summary>
     Public Sub Load2(ByVal id_menu As String)
         Screen_name = DorroLio.EFIDbModule.Trasforma_CallerName(id_menu)
-        CalneZa.EvneZa.Carico_lingua_form(MessageTexts.DialogTexts.f_BDM, StartupModule.LanguageCode, Me, Me.Name, True)
+        CalneZa.EvneZa.Carico_lingua_form(MessageTexts.DialogTexts.AppMenuFile, StartupModule.LanguageCode, Me, Me.Name, True)
         'Titolo
-        My.Forms.frmMDI.Title.Text = DeviceGridUtilities.DeviceGridHelper.GetLocalizedMenuText("frmMainMenu", id_menu, Nothing)
+        frmMDI.Title.Text = DeviceGridUtilities.DeviceGridHelper.GetLocalizedMenuText("frmMainMenu", id_menu, Nothing)
         ''''Carico stato dei controlli e checkboxes
         Gestione_frmSetCom_LOAD_FRMSETCOM()
     End Sub
@@ -119,57 +119,57 @@ Public Class frmSetCom
         StartupModule.LearnEnabled = CalneZa.MathModule.TrueToOne(_LEARNENABLE_0.Checked)
         ' Arguments after the region are section, key and value. The section and key names must
         ' match the ones used where these settings are read at startup.
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "Learn", "Enabled", CStr(StartupModule.LearnEnabled), False, False)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "Learn", "Enabled", CStr(StartupModule.LearnEnabled), False, False)
         StartupModule.SetupMapEnabled = CalneZa.MathModule.TrueToOne(_setupmap_0.Checked)
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "SetupMap", "Enabled", CStr(StartupModule.SetupMapEnabled), False, False)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "SetupMap", "Enabled", CStr(StartupModule.SetupMapEnabled), False, False)
         StartupModule.CustomToolsEnabled = CalneZa.MathModule.TrueToOne(CustomToolsCheckBox.Checked)
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "CustomTools", "Enabled", CStr(StartupModule.CustomToolsEnabled), False, False)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "CustomTools", "Enabled", CStr(StartupModule.CustomToolsEnabled), False, False)
         StartupModule.Md5CalculationEnabled = CalneZa.MathModule.TrueToOne(calculateMD5ofDownloadedCalibrations.Checked)
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "CalculateMD5", "Enabled", CStr(StartupModule.Md5CalculationEnabled), False, False)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "CalculateMD5", "Enabled", CStr(StartupModule.Md5CalculationEnabled), False, False)
         StartupModule.Md5CheckCommandEnabled = CalneZa.MathModule.TrueToOne(ShowMD5VerificationCommand.Checked)
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "MD5CheckCommand", "Enabled", CStr(StartupModule.Md5CheckCommandEnabled), False, False)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "MD5CheckCommand", "Enabled", CStr(StartupModule.Md5CheckCommandEnabled), False, False)
         StartupModule.HdpCrpEnabled = CalneZa.MathModule.TrueToOne(_HDRCRPManagement_0.Checked)
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "HDP_CRP", "Enabled", CStr(StartupModule.HdpCrpEnabled), False, False)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "HDP_CRP", "Enabled", CStr(StartupModule.HdpCrpEnabled), False, False)
         StartupModule.HdpCrpShowDeviceNameEnabled = CalneZa.MathModule.TrueToOne(ShowDeviceName.Checked)
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "HDP_CRP_ShowDeviceName", "Enabled", CStr(StartupModule.HdpCrpShowDeviceNameEnabled), False, False)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "HDP_CRP_ShowDeviceName", "Enabled", CStr(StartupModule.HdpCrpShowDeviceNameEnabled), False, False)
         StartupModule.HdpCrpIncludeDeviceNameEnabled = CalneZa.MathModule.TrueToOne(IncludeDeviceNameInCRPFiles.Checked)
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "HDP_CRP_IncludeDeviceNameInCRP", "Enabled", CStr(StartupModule.HdpCrpIncludeDeviceNameEnabled), False, False)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "HDP_CRP_IncludeDeviceNameInCRP", "Enabled", CStr(StartupModule.HdpCrpIncludeDeviceNameEnabled), False, False)
         StartupModule.NkftEnabled = CalneZa.MathModule.TrueToOne(NewKernelFilesTransmission.Checked)
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "NKFT", "Enabled", CStr(StartupModule.NkftEnabled), False, False)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "NKFT", "Enabled", CStr(StartupModule.NkftEnabled), False, False)
         StartupModule.CrpOutputEnabled = CalneZa.MathModule.TrueToOne(_CRPenable_0.Checked)
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "CRPOutput", "Enabled", CStr(StartupModule.CrpOutputEnabled), False, False)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "CRPOutput", "Enabled", CStr(StartupModule.CrpOutputEnabled), False, False)
         StartupModule.ResetDiagEnabled = CalneZa.MathModule.TrueToOne(_ResetDiagEnable_0.Checked)
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "ResetDiag", "Enabled", CStr(StartupModule.ResetDiagEnabled), False, False)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "ResetDiag", "Enabled", CStr(StartupModule.ResetDiagEnabled), False, False)
         StartupModule.OutputDiagnosisEnabled = CalneZa.MathModule.TrueToOne(_DiagnosiOutput_0.Checked)
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "OutputDiagnosis", "Enabled", CStr(StartupModule.OutputDiagnosisEnabled), False, False)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "OutputDiagnosis", "Enabled", CStr(StartupModule.OutputDiagnosisEnabled), False, False)
         StartupModule.CounterResetEnabled = CalneZa.MathModule.TrueToOne(_CounterReset_0.Checked)
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "CounterReset", "Enabled", CStr(StartupModule.CounterResetEnabled), False, False)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "CounterReset", "Enabled", CStr(StartupModule.CounterResetEnabled), False, False)
 
         ' From here on, flags use BoolToInt01 instead of TrueToOne. Load reads these with "<> 0",
         ' so any non-zero result counts as checked.
         StartupModule.NameAndDateChangeEnabled = CalneZa.MathModule.BoolToInt01(NameAndDateChange.Checked)
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "NameAndDateChange", "Enabled", CStr(StartupModule.NameAndDateChangeEnabled), False, False)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "NameAndDateChange", "Enabled", CStr(StartupModule.NameAndDateChangeEnabled), False, False)
 
         StartupModule.NameAndDateChangeConfirmationEnabled = CalneZa.MathModule.BoolToInt01(NameAndDateChangeConfirmation.Checked)
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "NameAndDateChangeConfirmationRequest", "Enabled", CStr(StartupModule.NameAndDateChangeConfirmationEnabled), False, False)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "NameAndDateChangeConfirmationRequest", "Enabled", CStr(StartupModule.NameAndDateChangeConfirmationEnabled), False, False)
 
         StartupModule.ConsistencyCheckEnabled = CalneZa.MathModule.BoolToInt01(continuouslyReadECUID.Checked)
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "ConsistencyCheckDeviceFirmware", "Enabled", CStr(StartupModule.ConsistencyCheckEnabled), False, False)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "ConsistencyCheckDeviceFirmware", "Enabled", CStr(StartupModule.ConsistencyCheckEnabled), False, False)
 
         StartupModule.EncryptionVisible = CalneZa.MathModule.BoolToInt01(VisualizzaStatoCriptatura.Checked)
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "Encryption", "Visible", CStr(StartupModule.EncryptionVisible), False, False)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "Encryption", "Visible", CStr(StartupModule.EncryptionVisible), False, False)
 
         StartupModule.RemovableDrivesDetectionEnabled = CalneZa.MathModule.BoolToInt01(RemovableDrivesDetectionCheckBox.Checked)
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "RemovableDrivesDetection", "Enabled", CStr(StartupModule.RemovableDrivesDetectionEnabled), False, False)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "RemovableDrivesDetection", "Enabled", CStr(StartupModule.RemovableDrivesDetectionEnabled), False, False)
 
         StartupModule.NetworkDrivesDetectionEnabled = CalneZa.MathModule.BoolToInt01(NetworkDrivesDetectionCheckBox.Checked)
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "NetworkDrivesDetection", "Enabled", CStr(StartupModule.NetworkDrivesDetectionEnabled), False, False)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "NetworkDrivesDetection", "Enabled", CStr(StartupModule.NetworkDrivesDetectionEnabled), False, False)
 
         StartupModule.ResetOptionFlag = CalneZa.MathModule.BoolToInt01(AutomaticallySelectTheSameDeviceInAllPages.Checked)
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "AutomaticallySelectTheSameDeviceInAllPages", "Enabled", CStr(StartupModule.ResetOptionFlag), False, False)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "AutomaticallySelectTheSameDeviceInAllPages", "Enabled", CStr(StartupModule.ResetOptionFlag), False, False)
 
         StartupModule.MemoryAreasReadingEnabled = CalneZa.MathModule.BoolToInt01(LetturaMemoriaEnabled.Checked)
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedRegion, "MemoryAreasReading", "Enabled", CStr(StartupModule.MemoryAreasReadingEnabled), False, False)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "MemoryAreasReading", "Enabled", CStr(StartupModule.MemoryAreasReadingEnabled), False, False)
 
         ' Runs after all writes so the menu is rebuilt from the complete, updated flag set.
         App.MenuNavigation.MenuNavigator.UpdateMenuVisibility()

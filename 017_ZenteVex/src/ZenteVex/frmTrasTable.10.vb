@@ -41,7 +41,7 @@ Partial Public Class frmTrasTable
 
                     Dim Parlist() As String = {NomeDeviceFromXML, System.IO.Path.GetFileName(DeviceFileFullPathWithMultiDeviceIDIFRequired)}
 
-                    If ControlHelper.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.DeviceMismatchTitle, MessageTexts.DialogTexts.DeviceMismatchText, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.YesNo, 250, Parlist) = MsgBoxResult.No Then Return False
+                    If CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.YesNo, 250, Parlist) = MsgBoxResult.No Then Return False
 
                 End If
 

@@ -34,10 +34,10 @@ Partial Public Class frmTrasTable
         If Not (DongleStartup.CommandFlags.TablePcAllowed And DongleStartup.CommandFlags.TableCmdAllowed) Then
             ' Without permission the message appears only if an interface is connected or the
             ' device is Ethernet. Otherwise the click ends silently.
-            If (StartupModule.DeviceCnt(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId)) Then
+            If (StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId)) Then
                 '--------------------------------------------
                 Messaggio = New String() {"Send Firmware + Calibration"}
-                DeviceGridHelper.VisualizzaMessaggio(MessageTexts.DialogTexts.strListaMsgTrasmissione, MessageTexts.DialogTexts.lngMsgTrasmissione, StartupModule.LanguageCode, Messaggio)
+                DeviceGridHelper.VisualizzaMessaggio(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, Messaggio)
                 Exit Sub
             End If
         Else
@@ -84,19 +84,19 @@ Partial Public Class frmTrasTable
                 If Not DongleStartup.CommandFlags.TableCmdAllowed Then
                     ' With no connected interface and no Ethernet device, the handler exits
                     ' without a message.
-                    If Not (StartupModule.DeviceCnt(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId)) Then Exit Sub
+                    If Not (StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId)) Then Exit Sub
                     '--------------------------------------------
                     Messaggio = New String() {"Send Main Calibration"}
-                    DeviceGridHelper.VisualizzaMessaggio(MessageTexts.DialogTexts.strListaMsgTrasmissione, MessageTexts.DialogTexts.lngMsgTrasmissione, StartupModule.LanguageCode, Messaggio)
+                    DeviceGridHelper.VisualizzaMessaggio(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, Messaggio)
                     Exit Sub
                 End If
             Else
                 SendMainCalibration.Enabled = SendMainCalibration.Enabled And DongleStartup.CommandFlags.TableFwAllowed
                 If Not DongleStartup.CommandFlags.TableFwAllowed Then
-                    If Not (StartupModule.DeviceCnt(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId)) Then Exit Sub
+                    If Not (StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId)) Then Exit Sub
                     '--------------------------------------------
                     Messaggio = New String() {"Send Learn Calibration"}
-                    DeviceGridHelper.VisualizzaMessaggio(MessageTexts.DialogTexts.strListaMsgTrasmissione, MessageTexts.DialogTexts.lngMsgTrasmissione, StartupModule.LanguageCode, Messaggio)
+                    DeviceGridHelper.VisualizzaMessaggio(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, Messaggio)
                     Exit Sub
                 End If
             End If
@@ -104,10 +104,10 @@ Partial Public Class frmTrasTable
             ' Setup calibration needs TableBinAllowed.
             SendSetupCalibration.Enabled = SendSetupCalibration.Enabled And DongleStartup.CommandFlags.TableBinAllowed
             If Not DongleStartup.CommandFlags.TableBinAllowed Then
-                If Not (StartupModule.DeviceCnt(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId)) Then Exit Sub
+                If Not (StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId)) Then Exit Sub
                 '--------------------------------------------
                 Messaggio = New String() {"Send Setup Calibration"}
-                DeviceGridHelper.VisualizzaMessaggio(MessageTexts.DialogTexts.strListaMsgTrasmissione, MessageTexts.DialogTexts.lngMsgTrasmissione, StartupModule.LanguageCode, Messaggio)
+                DeviceGridHelper.VisualizzaMessaggio(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, Messaggio)
                 Exit Sub
             End If
         End If

@@ -42,11 +42,11 @@ Namespace ZenteVex
                 ' path is added to it, and the joined list is written back before the combo is
                 ' refilled. The history must be read before it is overwritten.
                 Dim oldPath As String = indirizzo.Text
-                StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.LastDestination, _dataFolder, "Directory", oldPath, False, False)
-                Dim oldPathHidden As String = StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.LastDestination, _dataFolder, "DirectoryH", False)
+                StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _dataFolder, "Directory", oldPath, False, False)
+                Dim oldPathHidden As String = StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _dataFolder, "DirectoryH", False)
                 Dim newPathH As List(Of String) = ConnectionServices.ConnectionManager.AddPathToHistory(oldPathHidden, oldPath)
                 Dim newPathHidden As String = ConnectionServices.ConnectionManager.JoinPathHistory(newPathH)
-                StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.LastDestination, _dataFolder, "DirectoryH", newPathHidden, False, False)
+                StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _dataFolder, "DirectoryH", newPathHidden, False, False)
                 ConnectionServices.ConnectionManager.FillPathHistory(indirizzo, newPathH)
 
                 ' With PendingShortValue 0, only the binary send is offered and all S-record saves
@@ -74,7 +74,7 @@ Namespace ZenteVex
                     TrasmettiFirmware.Visible = True
                     ' The panel also collapses when _hasNoChildren is False, even when devices
                     ' exist.
-                    If ApplicationContext.ConfigLocations.GetDeviceCount(ListaDevice) = 0 Or Not _hasNoChildren Then
+                    If ApplicationContext.ConfigLocations.CountRows(ListaDevice) = 0 Or Not _hasNoChildren Then
                         SplitFiles.Panel2Collapsed = True
                     Else
                         Dim els19 As Integer = StartupModule.SharedData.GetDevice_Index(ProgrammingConstants.SessionTag)
@@ -200,7 +200,7 @@ Namespace ZenteVex
                                         ListaBin.Rows(e1).Selected = True
                                         ListaBin.Tag = nomeDefFw
                                         Dim vhs As DataGridView = ListaBin
-                                        ControlHelper.MessageBoxHelper.SelectRowByValue(vhs, nomeDefFw, 1, e1)
+                                        CalneZa.MessageModule.MessageBoxHelper.SelectRowByValue(vhs, nomeDefFw, 1, e1)
                                         ListaBin = vhs
 
                                     End If
@@ -210,9 +210,9 @@ Namespace ZenteVex
                                 TrasmettiFirmware.Enabled = DongleStartup.CommandFlags.CanSendFirmware
 
                                 If ProgrammingConstants.SharedDataSet.Tables.Contains("PrgProgrammerHeader") Then
-                                    SalvaBinNk.Enabled = StartupModule.ProgrammerAvailable
+                                    SalvaBinNk.Enabled = StartupModule.EcuComServerPresent
                                     If TrasmettiFirmware.Enabled Then
-                                        TrasmettiFirmware.Enabled = StartupModule.ProgrammerAvailable
+                                        TrasmettiFirmware.Enabled = StartupModule.EcuComServerPresent
                                     End If
                                 End If
                             Else
@@ -227,7 +227,7 @@ Namespace ZenteVex
                                     MainCalibrationList.Rows(e2).Selected = True
                                     MainCalibrationList.Tag = CStr(MainCalibrationList.Rows(e2).Cells(1).Value)
                                     Dim vhs As DataGridView = MainCalibrationList
-                                    ControlHelper.MessageBoxHelper.SelectRowByValue(vhs, MainCalibrationList.Tag, 1, e1)
+                                    CalneZa.MessageModule.MessageBoxHelper.SelectRowByValue(vhs, MainCalibrationList.Tag, 1, e1)
                                     MainCalibrationList = vhs
                                 End If
 
@@ -290,7 +290,7 @@ Namespace ZenteVex
                                     SetupCalibrationList.Rows(e3).Selected = True
                                     SetupCalibrationList.Tag = CStr(SetupCalibrationList.Rows(e3).Cells(1).Value)
                                     Dim vhs As DataGridView = SetupCalibrationList
-                                    ControlHelper.MessageBoxHelper.SelectRowByValue(vhs, SetupCalibrationList.Tag, 1, e3)
+                                    CalneZa.MessageModule.MessageBoxHelper.SelectRowByValue(vhs, SetupCalibrationList.Tag, 1, e3)
                                     SetupCalibrationList = vhs
                                 End If
 
@@ -314,8 +314,8 @@ Namespace ZenteVex
                                     If CType(vvy(0).Item("ToDeviceVia"), Integer) = 2 Then
                                         SaveSetupCalibrationNK.Visible = True
                                         If ProgrammingConstants.SharedDataSet.Tables.Contains("PrgProgrammerHeader") Then
-                                            SendSetupCalibration.Enabled = SetupCalibrationList.Rows.Count > 0 And StartupModule.ProgrammerAvailable
-                                            SaveSetupCalibrationNK.Enabled = SetupCalibrationList.Rows.Count > 0 And StartupModule.ProgrammerAvailable
+                                            SendSetupCalibration.Enabled = SetupCalibrationList.Rows.Count > 0 And StartupModule.EcuComServerPresent
+                                            SaveSetupCalibrationNK.Enabled = SetupCalibrationList.Rows.Count > 0 And StartupModule.EcuComServerPresent
                                         Else
                                             SendSetupCalibration.Enabled = False
                                             SaveSetupCalibrationNK.Enabled = False
@@ -366,7 +366,7 @@ Namespace ZenteVex
                                     Dim vhs As DataGridView = ListaBin
                                     ' dim21 gets the tagged file's extension in upper case without
                                     ' a dot. It stays "" when no row matches the tag.
-                                    tst4 = ControlHelper.MessageBoxHelper.FindRowByValue(vhs, ListaBin.Tag, 1, dim15)
+                                    tst4 = CalneZa.MessageModule.MessageBoxHelper.SelectRowByValue(vhs, ListaBin.Tag, 1, dim15)
                                     ListaBin = vhs
 
                                     If tst4 = True Then
@@ -533,9 +533,9 @@ Namespace ZenteVex
                                             ' The chosen destination index is saved, or -1 when
                                             ' the list is empty.
                                             If ListaDestTab.Items.Count > 0 Then
-                                                StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.LastDestination, _dataFolder, "ListaDestTab", selIndex, False, False)
+                                                StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _dataFolder, "ListaDestTab", selIndex, False, False)
                                             Else
-                                                StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.LastDestination, _dataFolder, "ListaDestTab", -1, False, False)
+                                                StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _dataFolder, "ListaDestTab", -1, False, False)
                                             End If
                                             ' The destination panel is shown only when there are
                                             ' at least two entries to choose from.
@@ -553,7 +553,7 @@ Namespace ZenteVex
                                         Dim tst As Boolean = (CType(rowsUpld(selIndex16).Item("ToDeviceVia"), Integer) = 2)
                                         SaveMainCalibrationNK.Visible = tst
 
-                                        SaveMainCalibrationNK.Enabled = MainCalibrationList.Rows.Count > 0 And StartupModule.ProgrammerAvailable
+                                        SaveMainCalibrationNK.Enabled = MainCalibrationList.Rows.Count > 0 And StartupModule.EcuComServerPresent
 
                                         ' A device that is itself in the memory map does not get a
                                         ' separate main calibration send.

@@ -46,7 +46,7 @@ Partial Public Class frmTrasTable
             If Not File.Exists(StartupModule.SharedData.CleanMultiDeviceSuffix(sDeviceFileName)) Then Exit Sub
         End If
         Dim MemoryMapCalFile As String = GetSelectedBinName()
-        Dim FullPathName As String = ControlHelper.MessageBoxHelper.LocateFile(ControlHelper.MessageBoxHelper.GetTreePathFromControl(TreeDirectoryControl) & "\" & MemoryMapCalFile)
+        Dim FullPathName As String = CalneZa.MessageModule.MessageBoxHelper.NormalizeSlash(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl) & "\" & MemoryMapCalFile)
         If Not File.Exists(FullPathName) Then
             ' A missing binary only raises FlagSeven; no message is shown from here.
             MainMenuNotifier.FlagSeven = True
@@ -59,9 +59,9 @@ Partial Public Class frmTrasTable
         Do
             If sw.ElapsedMilliseconds > _waitTimeoutMs Then
                 Dim vbox As String() = {FullPathName}
-                ControlHelper.MessageBoxHelper.OutputMessage(AppForms.AppContext.MainFormContainer.frmMDI,
-                                                             MessageTexts.DialogTexts.TransferErrorMessage,
-                                                             MessageTexts.DialogTexts.TransferCalibrationCaption,
+                CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI,
+                                                             MessageTexts.DialogTexts.CommonMenuFile,
+                                                             MessageTexts.DialogTexts.AppMenuFile,
                                                              StartupModule.LanguageCode,
                                                              MsgBoxStyle.OkOnly,
                                                              103, vbox)
@@ -75,7 +75,7 @@ Partial Public Class frmTrasTable
             ' When ShowMessageIfCalibrationNotValid is False, the calibration is dropped, and an
             ' empty path goes to the check and to ProgramDevice.
             If selectedSetupCal <> "" And ShowMessageIfCalibrationNotValid Then
-                oTempNameImmagineCalibrazion = ControlHelper.MessageBoxHelper.LocateFile(ControlHelper.MessageBoxHelper.GetTreePathFromControl(Me.TreeDirectoryControl) & "\" & selectedSetupCal)
+                oTempNameImmagineCalibrazion = CalneZa.MessageModule.MessageBoxHelper.NormalizeSlash(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(Me.TreeDirectoryControl) & "\" & selectedSetupCal)
             Else
                 oTempNameImmagineCalibrazion = ""
             End If
@@ -85,7 +85,7 @@ Partial Public Class frmTrasTable
                 ' This only reserves a random name in the temp folder. The converter writes the
                 ' file.
                 oNewTempNameCalibrazionFile = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-                Dim Calibrazione As Calibration = New Calibration(StartupModule.DefaultLanguageId, StartupModule.DeviceConnections(0).ECTCommObj, StartupModule.IsUpdateAvailable, StartupModule.SharedData, StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.OsSupport)
+                Dim Calibrazione As Calibration = New Calibration(StartupModule.DefaultLanguageId, StartupModule.ServerNodes(0).ECTCommObj, StartupModule.IsUpdateAvailable, StartupModule.SharedData, StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.DevicesRootPath)
                 Calibrazione.Requested_Calibration_Type_assignment = DeviceGridHelper.PendingShortValue
                 Calibrazione.BasicCalibrationInfo.Devicename = StartupModule.CurrentDeviceId
                 Calibrazione.BasicCalibrationInfo.TabelType = 0
@@ -113,7 +113,7 @@ Partial Public Class frmTrasTable
 
             End If
         End If
-        StartupModule.DeviceConnections(0).ECTCommObj.SCO_Server_CheckCodiceInterfacciaCan(DongleStartup.CommandFlags.CanCode, 0, 0)
+        StartupModule.ServerNodes(0).ECTCommObj.SCO_Server_CheckCodiceInterfacciaCan(DongleStartup.CommandFlags.CanCode, 0, 0)
 
         Me.Enabled = False
         Dim oPCparams As String = ""
@@ -133,9 +133,9 @@ Partial Public Class frmTrasTable
                 ' Both states are passed as text, so a False flag sends {"True", "False"} to
                 ' message 40.
                 Dim pArguments() As String = {CStr(Not bSecurityKeyFlag), CStr(bSecurityKeyFlag)}
-                ControlHelper.MessageBoxHelper.OutputMessage(AppForms.AppContext.MainFormContainer.frmMDI,
-                                                             MessageTexts.DialogTexts.TransferErrorMessage,
-                                                             MessageTexts.DialogTexts.TransferCalibrationCaption,
+                CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI,
+                                                             MessageTexts.DialogTexts.CommonMenuFile,
+                                                             MessageTexts.DialogTexts.AppMenuFile,
                                                              StartupModule.LanguageCode,
                                                              MsgBoxStyle.OkOnly, 40, pArguments)
             End If
@@ -217,7 +217,7 @@ Partial Public Class frmTrasTable
             UpdateTransferView(False)
 
             ListaBin.Enabled = True
-            ConnectionServices.ConnectionManager.RestoreGridSelection(ListaBin)
+            ConnectionServices.ConnectionManager.Scroll_Lista_Devices_All_Desired_CurrentCondition(ListaBin)
         End If
     End Sub
 
@@ -236,7 +236,7 @@ Partial Public Class frmTrasTable
             Next
 
             _lastPath = UCase(CStr(ListaBin.Rows(iIndex).Cells(1).Value))
-            _lastFileName = UCase(ControlHelper.MessageBoxHelper.LocateFile(ControlHelper.MessageBoxHelper.GetTreePathFromControl(Me.TreeDirectoryControl) & "\" & _lastPath))
+            _lastFileName = UCase(CalneZa.MessageModule.MessageBoxHelper.NormalizeSlash(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(Me.TreeDirectoryControl) & "\" & _lastPath))
             ' The key is the located file's extension without its dot, upper-cased. For example,
             ' "X.ABC" gives "ABC".
             _encryptionKey = UCase(FileModule.GetFileExtWithoutDot(UCase(Trim(_lastFileName))))
@@ -262,7 +262,7 @@ Partial Public Class frmTrasTable
             UpdateTransferView(False)
 
             dgv.Enabled = True
-            ConnectionServices.ConnectionManager.RestoreGridSelection(dgv)
+            ConnectionServices.ConnectionManager.Scroll_Lista_Devices_All_Desired_CurrentCondition(dgv)
         End If
     End Sub
 

@@ -31,7 +31,7 @@ Partial Public Class frmTrasTable
         '------------------------------------------------------------------------------------
         _isBusy = True
 
-        DeviceUiServices.BusyIndicator.ChiudiDBT()
+        DeviceUiServices.BusyIndicator.PulisciLog()
 
         ' Input controls stay disabled until the reload finishes. The send buttons are re-enabled
         ' later only from the Tag checks.
@@ -187,24 +187,24 @@ Partial Public Class frmTrasTable
 
         ' carica conf da db (da dtb)
         '------------------------------------------------------------------------------------
-        If StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.gblLngLang, _dataFolder, "Directory", False) <> "" Then
-            If StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.gblLngLang, _dataFolder, "DirectoryH", False) <> "" Then
-                Dim ListaRecentVisited As List(Of String) = ConnectionServices.ConnectionManager.Split(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.gblLngLang, _dataFolder, "DirectoryH", False), "")
-                ConnectionServices.ConnectionManager.DirectoryRecentVisited(Me.indirizzo, ListaRecentVisited)
+        If StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _dataFolder, "Directory", False) <> "" Then
+            If StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _dataFolder, "DirectoryH", False) <> "" Then
+                Dim ListaRecentVisited As List(Of String) = ConnectionServices.ConnectionManager.StringaToStringList(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _dataFolder, "DirectoryH", False), "")
+                ConnectionServices.ConnectionManager.FillPathHistory(Me.indirizzo, ListaRecentVisited)
             End If
 
             Dim gd As String
-            gd = StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.gblLngLang, _dataFolder, "Directory", False)
+            gd = StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _dataFolder, "Directory", False)
 
             ' Paths shorter than three characters are ignored. "c:\" (length 3) passes, "c:" does
             ' not. A saved folder that no longer exists falls back to c:\.
             If Len(gd) > 2 Then
                 Try
                     If System.IO.Directory.Exists(gd) Then
-                        ControlHelper.MessageBoxHelper.Directory_Change(Me.TreeDirectoryControl, gd)                    'cambia la directory visualizzando nel listbox i files contenuti nella directory specificata
+                        CalneZa.MessageModule.MessageBoxHelper.SelectPath(Me.TreeDirectoryControl, gd)                    'cambia la directory visualizzando nel listbox i files contenuti nella directory specificata
                         Me.indirizzo.Text = gd
                     Else
-                        ControlHelper.MessageBoxHelper.Directory_Change(Me.TreeDirectoryControl, "c:\")                    'cambia la directory visualizzando nel listbox i files contenuti nella directory specificata
+                        CalneZa.MessageModule.MessageBoxHelper.SelectPath(Me.TreeDirectoryControl, "c:\")                    'cambia la directory visualizzando nel listbox i files contenuti nella directory specificata
                         Me.indirizzo.Text = "c:\"
                     End If
                     validazione_indirizzo()
@@ -218,7 +218,7 @@ Partial Public Class frmTrasTable
 
         ' Runs whether or not the folder restore succeeded. It must come before the selection
         ' restores below, because those look up names in the refreshed lists.
-        RefreshFileLists(ControlHelper.MessageBoxHelper.Directory_CurrentSelected(Me.TreeDirectoryControl))
+        RefreshFileLists(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(Me.TreeDirectoryControl))
 
         Dim Str1 As String
         Dim Str2 As String
@@ -228,15 +228,15 @@ Partial Public Class frmTrasTable
 
         '--------------------------------------------------
 
-        Str1 = Trim(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.gblLngLang, _dataFolder, "ListaBinSelectedName", False))
+        Str1 = Trim(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _dataFolder, "ListaBinSelectedName", False))
         Me.ListaBin.Enabled = False
         ' Tag holds the selected name. An empty Tag at the end disables the send buttons, so every
         ' path below must leave Tag set or empty on purpose.
         Me.ListaBin.Tag = ""
 
-        If ControlHelper.MessageBoxHelper.TrovaElemento_StringaInTabella(Me.ListaBin, Str1, 1, Codice) Then
+        If CalneZa.MessageModule.MessageBoxHelper.SelectRowByValue(Me.ListaBin, Str1, 1, Codice) Then
             Me.ListaBin.Tag = Str1
-            ControlHelper.MessageBoxHelper.SelezionaElemento_StringaInTabella(Me.ListaBin, Str1, 1, Codice)
+            CalneZa.MessageModule.MessageBoxHelper.SelectRowByValue(Me.ListaBin, Str1, 1, Codice)
             ' Row 0 is deselected first in case it carried the default selection, so that only the
             ' found row stays selected.
             Me.ListaBin.Rows(0).Selected = False
@@ -249,7 +249,7 @@ Partial Public Class frmTrasTable
                 Codice = 0
                 Str1 = CStr(Me.ListaBin.Rows(Codice).Cells(1).Value)
                 Me.ListaBin.Tag = Str1
-                ControlHelper.MessageBoxHelper.SelezionaElemento_StringaInTabella(Me.ListaBin, Str1, 1, Codice)
+                CalneZa.MessageModule.MessageBoxHelper.SelectRowByValue(Me.ListaBin, Str1, 1, Codice)
                 Me.ListaBin.Rows(Codice).Selected = True
             End If
         End If
@@ -258,12 +258,12 @@ Partial Public Class frmTrasTable
 
         '--------------------------------------------------
 
-        Str2 = Trim(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.gblLngLang, _dataFolder, "ListaTabSelectedName", False))
+        Str2 = Trim(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _dataFolder, "ListaTabSelectedName", False))
         Me.MainCalibrationList.Enabled = False
         Me.MainCalibrationList.Tag = ""
-        If ControlHelper.MessageBoxHelper.TrovaElemento_StringaInTabella(Me.MainCalibrationList, Str2, 1, CodiceTabella) Then
+        If CalneZa.MessageModule.MessageBoxHelper.SelectRowByValue(Me.MainCalibrationList, Str2, 1, CodiceTabella) Then
             Me.MainCalibrationList.Tag = Str2
-            ControlHelper.MessageBoxHelper.SelezionaElemento_StringaInTabella(Me.MainCalibrationList, Str2, 1, CodiceTabella)
+            CalneZa.MessageModule.MessageBoxHelper.SelectRowByValue(Me.MainCalibrationList, Str2, 1, CodiceTabella)
             Me.MainCalibrationList.Rows(0).Selected = False
             Me.MainCalibrationList.Rows(CodiceTabella).Selected = True
         Else
@@ -271,7 +271,7 @@ Partial Public Class frmTrasTable
                 CodiceTabella = 0
                 Str2 = CStr(Me.MainCalibrationList.Rows(CodiceTabella).Cells(1).Value)
                 Me.MainCalibrationList.Tag = Str2
-                ControlHelper.MessageBoxHelper.SelezionaElemento_StringaInTabella(Me.MainCalibrationList, Str2, 1, CodiceTabella)
+                CalneZa.MessageModule.MessageBoxHelper.SelectRowByValue(Me.MainCalibrationList, Str2, 1, CodiceTabella)
                 Me.MainCalibrationList.Rows(CodiceTabella).Selected = False
                 Me.MainCalibrationList.Rows(CodiceTabella).Selected = True
             End If
@@ -280,19 +280,19 @@ Partial Public Class frmTrasTable
 
         '--------------------------------------------------
 
-        ListaSetupTabSel = Trim(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.gblLngLang, _dataFolder, "ListaSetupTabSelectedName", False))
+        ListaSetupTabSel = Trim(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _dataFolder, "ListaSetupTabSelectedName", False))
         Me.SetupCalibrationList.Enabled = False
         Me.SetupCalibrationList.Tag = ""
-        If ControlHelper.MessageBoxHelper.TrovaElemento_StringaInTabella(Me.SetupCalibrationList, ListaSetupTabSel, 1, CodiceTabella) Then
+        If CalneZa.MessageModule.MessageBoxHelper.SelectRowByValue(Me.SetupCalibrationList, ListaSetupTabSel, 1, CodiceTabella) Then
             Me.SetupCalibrationList.Tag = ListaSetupTabSel
-            ControlHelper.MessageBoxHelper.SelezionaElemento_StringaInTabella(Me.SetupCalibrationList, ListaSetupTabSel, 1, CodiceTabella)
+            CalneZa.MessageModule.MessageBoxHelper.SelectRowByValue(Me.SetupCalibrationList, ListaSetupTabSel, 1, CodiceTabella)
             Me.SetupCalibrationList.Rows(0).Selected = False
             Me.SetupCalibrationList.Rows(CodiceTabella).Selected = True
         Else
             If Me.SetupCalibrationList.Rows.Count > 0 Then
                 CodiceTabella = 0
                 Me.SetupCalibrationList.Tag = CStr(Me.SetupCalibrationList.Rows(CodiceTabella).Cells(1).Value)
-                ControlHelper.MessageBoxHelper.SelezionaElemento_StringaInTabella(Me.SetupCalibrationList, ListaSetupTabSel, 1, CodiceTabella)
+                CalneZa.MessageModule.MessageBoxHelper.SelectRowByValue(Me.SetupCalibrationList, ListaSetupTabSel, 1, CodiceTabella)
                 Me.SetupCalibrationList.Rows(CodiceTabella).Selected = False
                 Me.SetupCalibrationList.Rows(CodiceTabella).Selected = True
             End If
@@ -397,7 +397,7 @@ Partial Public Class frmTrasTable
                             ' Val("") returns 0, so with no saved value LastSelected becomes 0 and
                             ' the first entry is checked. The -1 branch runs only for a negative
                             ' saved value or a failed read.
-                            LastSelected = CInt(Val(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.gblLngLang, _dataFolder, "ListaDestTab", False)))
+                            LastSelected = CInt(Val(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _dataFolder, "ListaDestTab", False)))
 
                         Catch Exx As Exception
 

@@ -31,7 +31,7 @@ Partial Public Class frmTrasTable
         InitializeComponent()
 
         ' Aggiungere le eventuali istruzioni di inizializzazione dopo la chiamata a InitializeComponent().
-        ControlHelper.MessageBoxHelper.ApplyCurrentCulture(TreeDirectoryControl)
+        CalneZa.MessageModule.MessageBoxHelper.InitializeDirectoryTree(TreeDirectoryControl)
 
         ListaDevice.RowTemplate.Height = StartupModule.WriteRetryCount
         ListaBin.RowTemplate.Height = StartupModule.WriteRetryCount
@@ -76,7 +76,7 @@ Partial Public Class frmTrasTable
             Exit Sub
         End If
         CurrentDeviceFileFolderPath = GetSelectedFileName(selectedCalibDatagridview)
-        calibrationFileFullPath = ControlHelper.MessageBoxHelper.GetFullPath(ControlHelper.MessageBoxHelper.GetSubDirectoryPath(TreeDirectoryControl) & "\" & CurrentDeviceFileFolderPath)
+        calibrationFileFullPath = CalneZa.MessageModule.MessageBoxHelper.NormalizeSlash(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl) & "\" & CurrentDeviceFileFolderPath)
         'Controllo se il file esiste 
         If File.Exists(calibrationFileFullPath) = False Then
             MainMenuNotifier.FlagSeven = True
@@ -91,7 +91,7 @@ Partial Public Class frmTrasTable
             Do
                 If sw.ElapsedMilliseconds > _waitTimeoutMs Then
                     Dim inUseParams() As String = {calibrationFileFullPath}
-                    ControlHelper.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.Messages, MessageTexts.DialogTexts.Titles, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 103, inUseParams)
+                    CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 103, inUseParams)
                     Exit Sub
                 End If
             Loop While FileIsInUse(calibrationFileFullPath)
@@ -105,7 +105,7 @@ Partial Public Class frmTrasTable
                 ' The setup list always uses table type 3 and leaves the branch at 0.
                 TabelType = 3
             End If
-            StartupModule.DevicesCollection(0).ECTCommObj.SCO_Server_CheckCodiceInterfacciaCan(DongleStartup.CommandFlags.DeviceConnected, 0, 0)
+            StartupModule.ServerNodes(0).ECTCommObj.SCO_Server_CheckCodiceInterfacciaCan(DongleStartup.CommandFlags.DeviceConnected, 0, 0)
             ' Nothing in the panel responds until the re-enable below. A close request made
             ' meanwhile only sets CloseRequested.
             Me.Enabled = False
@@ -119,8 +119,8 @@ Partial Public Class frmTrasTable
             ' programming whatever the outcome, and a failed delete is ignored.
             Dim TempBinFile As String = Path.Combine(Path.GetTempPath(), path2:=Path.GetRandomFileName)
             Dim NewCalibrationThread As Calibration = New Calibration _
-                (StartupModule.DefaultLanguageId, StartupModule.DevicesCollection(0).ECTCommObj, StartupModule.IsUpdateAvailable, StartupModule.SharedData, _
-                 StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.ConfigPath)
+                (StartupModule.DefaultLanguageId, StartupModule.ServerNodes(0).ECTCommObj, StartupModule.IsUpdateAvailable, StartupModule.SharedData, _
+                 StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName)
             NewCalibrationThread.Requested_Calibration_Type_assignment = TabelType
             NewCalibrationThread.BasicCalibrationInfo.Devicename = StartupModule.CurrentDeviceId
             NewCalibrationThread.BasicCalibrationInfo.TabelType = 0
@@ -134,7 +134,7 @@ Partial Public Class frmTrasTable
                         ' CStr of a Boolean gives "True" or "False", so RetryBonding = False
                         ' yields {"True", "False"}.
                         Dim params(1) As String : params(0) = CStr(Not RetryBonding) : params(1) = CStr(RetryBonding)
-                        ControlHelper.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.Messages, MessageTexts.DialogTexts.Titles, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 40, params)
+                        CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 40, params)
                     End If
                 End If
                 ' This runs whenever the binary was built, whether or not ProgramDevice returned
@@ -215,9 +215,9 @@ Partial Public Class frmTrasTable
         ' Destination tabs are cleared before the file lists are refilled for the new device.
         ListaDestTab.Items.Clear() : _destinationTabNames.Clear()
         UpdateTransferView(True)
-        RefreshFileLists(ControlHelper.MessageBoxHelper.GetSubDirectoryPath(TreeDirectoryControl))
+        RefreshFileLists(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl))
         UpdateTransferView(True)
-        ConnectionServices.ConnectionManager.OnDeviceSelectionChanged(ListaDevice)
+        ConnectionServices.ConnectionManager.Scroll_Lista_Devices_All_Desired_CurrentCondition(ListaDevice)
         DeviceGridHelper.AttachGridAndApply(ListaDevice)
     End Sub
 
@@ -252,7 +252,7 @@ Partial Public Class frmTrasTable
             selectedDeviceGridRowIndex = selectedRow.Index
             deviceIndex = ListaDevice.Rows(selectedDeviceGridRowIndex).Cells("DeviceIndexColumn").Value
             deviceFileFullPath = StartupModule.SharedData.GetDeviceFileFullPathWithMultiDeviceIDIFRequired(ListaDevice, selectedDeviceGridRowIndex)
-            ApplicationContext.ConfigLocations.SaveSettings(_dataFolder, _
+            ApplicationContext.ConfigLocations.ResetCallbackMenuBack(_dataFolder, _
                             "Device", _
                             deviceFileFullPath, _
                             StartupModule.SharedData.GetIdUnicoDaRiga(deviceIndex))
@@ -263,7 +263,7 @@ Partial Public Class frmTrasTable
             ' Each Tag is saved only when non-empty. Each save sits in its own Try, so one failure
             ' does not skip the others, and errors only reach the debug output.
             If CStr(ListaBin.Tag) <> "" Then
-                StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SettingsTable, _dataFolder, "ListaBinSelectedName", CStr(ListaBin.Tag), False, False)
+                StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, _dataFolder, "ListaBinSelectedName", CStr(ListaBin.Tag), False, False)
             End If
         Catch ex As Exception
             SuperDebugPrint(ex.Message)
@@ -272,7 +272,7 @@ Partial Public Class frmTrasTable
             If CStr(MainCalibrationList.Tag) <> "" Then
                 StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, _
                  StartupModule.DeviceAlterMode, _
-                    ApplicationContext.ConfigLocations.SettingsTable, _
+                    ApplicationContext.ConfigLocations.UserFileName, _
                     _dataFolder, _
                     "ListaTabSelectedName", _
                     CStr(MainCalibrationList.Tag), _
@@ -286,7 +286,7 @@ Partial Public Class frmTrasTable
             If CStr(SetupCalibrationList.Tag) <> "" Then
                 StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, _
                 StartupModule.DeviceAlterMode, _
-                   ApplicationContext.ConfigLocations.SettingsTable, _
+                   ApplicationContext.ConfigLocations.UserFileName, _
                    _dataFolder, _
                    "ListaSetupTabSelectedName", _
                    CStr(SetupCalibrationList.Tag), _
@@ -333,7 +333,7 @@ Partial Public Class frmTrasTable
         If Not File.Exists(StartupModule.SharedData.CleanMultiDeviceSuffix(currentDeviceFileFullPath)) Then Exit Sub
         selectedBinName = GetSelectedBinName()
         'controllo se il file di calibrazione esiste
-        calibrationFileFullPath = ControlHelper.MessageBoxHelper.GetFullPath(ControlHelper.MessageBoxHelper.GetSubDirectoryPath(TreeDirectoryControl) & "\" & selectedBinName)
+        calibrationFileFullPath = CalneZa.MessageModule.MessageBoxHelper.NormalizeSlash(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl) & "\" & selectedBinName)
         If Not File.Exists(calibrationFileFullPath) Then
             MainMenuNotifier.FlagSeven = True
             Exit Sub
@@ -343,7 +343,7 @@ Partial Public Class frmTrasTable
         Do
             If sw.ElapsedMilliseconds > _waitTimeoutMs Then
                 Dim inUseParams() As String = {calibrationFileFullPath}
-                ControlHelper.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.Messages, MessageTexts.DialogTexts.Titles, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 103, inUseParams)
+                CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 103, inUseParams)
                 Exit Sub
             End If
         Loop While FileIsInUse(calibrationFileFullPath)
@@ -361,7 +361,7 @@ Partial Public Class frmTrasTable
             Dim previousServerConnected As Boolean
             Dim fileAccepted As Boolean
             Do
-                saveDialog.InitialDirectory = ControlHelper.MessageBoxHelper.GetFullPath(ControlHelper.MessageBoxHelper.GetSubDirectoryPath(TreeDirectoryControl))
+                saveDialog.InitialDirectory = CalneZa.MessageModule.MessageBoxHelper.NormalizeSlash(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl))
                 saveDialog.FileName = GetFileWithoutExt(selectedBinName)
                 saveDialog.Title = dialogTitle
                 ' This gives DefaultExt = "S19", without a dot, as the dialog expects.
@@ -382,7 +382,7 @@ Partial Public Class frmTrasTable
                 fileAccepted = False
                 If File.Exists(saveDialog.FileName) Then
                     Dim overwriteParams() As String = {vbCrLf & saveDialog.FileName}
-                    Dim answer As MsgBoxResult = ControlHelper.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.Messages, MessageTexts.DialogTexts.Titles, StartupModule.LanguageCode, MsgBoxStyle.YesNo, 25, overwriteParams)
+                    Dim answer As MsgBoxResult = CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.YesNo, 25, overwriteParams)
                     If answer = MsgBoxResult.Cancel Then Exit Sub
                     ' Answering No reopens the dialog.
                     If answer = MsgBoxResult.Yes Then fileAccepted = True

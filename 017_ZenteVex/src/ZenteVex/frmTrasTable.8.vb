@@ -55,7 +55,7 @@ Partial Public Class frmTrasTable
 
                     ' The source file is the selected grid entry inside the folder chosen in the
                     ' directory tree.
-                    FullFileNameParam = ControlHelper.MessageBoxHelper.CleanFileName(ControlHelper.MessageBoxHelper.GetLocation(TreeDirectoryControl) & "\" & StrFileNameParam)
+                    FullFileNameParam = CalneZa.MessageModule.MessageBoxHelper.NormalizeSlash(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl) & "\" & StrFileNameParam)
 
                     ' A missing source file only raises FlagSeven and leaves, with no message
                     ' here.
@@ -73,7 +73,7 @@ Partial Public Class frmTrasTable
                     Do
                         If WatchChecker.ElapsedMilliseconds > _waitTimeoutMs Then
                             Dim frmMsg() As String = {FullFileNameParam}
-                            ControlHelper.MessageBoxHelper.WriteMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.CurrentLanguage, MessageTexts.DialogTexts.MessageTable, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 103, frmMsg)
+                            CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.AppMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 103, frmMsg)
                             Exit Sub
                         End If
                     Loop While CalneZa.FileModule.FileIsInUse(FullFileNameParam)
@@ -89,7 +89,7 @@ Partial Public Class frmTrasTable
                         filtro = filtro.Substring(1)
                     End If
 
-                    titolo = MessageTexts.DialogTexts.Translate("SAVE_XCALIBRATION_TITLE", "STANDARD_SAVE")
+                    titolo = MessageTexts.DialogTexts.GetText("SAVE_XCALIBRATION_TITLE", "STANDARD_SAVE")
 
                     Dim myDlg As New SaveFileDialog
                     Dim StrFileExt As String
@@ -100,7 +100,7 @@ Partial Public Class frmTrasTable
                     ' picks a new one, and until the name has an extension. Answering No reopens
                     ' the dialog.
                     Do
-                        myDlg.InitialDirectory = ControlHelper.MessageBoxHelper.CleanFileName(ControlHelper.MessageBoxHelper.GetLocation(TreeDirectoryControl))
+                        myDlg.InitialDirectory = CalneZa.MessageModule.MessageBoxHelper.NormalizeSlash(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl))
 
                         myDlg.FileName = CalneZa.FileModule.GetFileWithoutExt(StrFileNameParam)
                         myDlg.Title = titolo
@@ -128,7 +128,7 @@ Partial Public Class frmTrasTable
                         If System.IO.File.Exists(myDlg.FileName) Then
                             Dim myArr(0) As String
                             myArr(0) = vbCrLf & myDlg.FileName
-                            Select Case ControlHelper.MessageBoxHelper.WriteMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.CurrentLanguage, MessageTexts.DialogTexts.MessageTable, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.YesNo, 25, myArr)
+                            Select Case CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.AppMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.YesNo, 25, myArr)
                                 Case MsgBoxResult.Cancel : Exit Sub
                                 Case MsgBoxResult.Yes : CheckExt = True
                                 Case Else
@@ -156,8 +156,8 @@ Partial Public Class frmTrasTable
                         Dim currTemp As String = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())
 
                         ' The calibration always uses the first entry of DeviceCommList.
-                        MyCalibration = New TalvaLor.Calibration(PriteVia.StartupModule.DefaultLanguageId, PriteVia.StartupModule.DeviceCommList(0).ECTCommObj, PriteVia.StartupModule.IsUpdateAvailable, PriteVia.StartupModule.SharedData, PriteVia.StartupModule.RemoteDeviceManager, PriteVia.StartupModule.DeviceAlterMode,
-                            ApplicationContext.ConfigLocations.DefaultConfig)
+                        MyCalibration = New TalvaLor.Calibration(PriteVia.StartupModule.DefaultLanguageId, PriteVia.StartupModule.ServerNodes(0).ECTCommObj, PriteVia.StartupModule.IsUpdateAvailable, PriteVia.StartupModule.SharedData, PriteVia.StartupModule.RemoteDeviceManager, PriteVia.StartupModule.DeviceAlterMode,
+                            ApplicationContext.ConfigLocations.UserFileName)
 
                         MyCalibration.Requested_Calibration_Type_assignment = TypeOfCalibration
 
@@ -242,7 +242,7 @@ Partial Public Class frmTrasTable
             Dim Answer As MsgBoxResult
 
             ' The stored index is text; Val turns a missing or non-numeric value into 0.
-            ReturnedSRecordAddress = CInt(Val(PriteVia.StartupModule.SharedData.Carica_Settaggi(PriteVia.StartupModule.RemoteDeviceManager, PriteVia.StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedDeviceType, "SRecordAddressSpace", "Index", False)))
+            ReturnedSRecordAddress = CInt(Val(PriteVia.StartupModule.SharedData.Carica_Settaggi(PriteVia.StartupModule.RemoteDeviceManager, PriteVia.StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "SRecordAddressSpace", "Index", False)))
             SelectedSRecordAddress = ReturnedSRecordAddress
             FileAlreadyExist = False
             ExtraMessage = ""
@@ -252,7 +252,7 @@ Partial Public Class frmTrasTable
             ' button is No. The subtraction assumes address_stop is not below address_start.
             If ((address_stop - address_start) + 1 < configdata.Length) Then
                 Dim frmMsg() As String = {Str((address_stop - address_start) + 1), Str(configdata.Length)}
-                Answer = ControlHelper.MessageBoxHelper.WriteMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.CurrentLanguage, MessageTexts.DialogTexts.MessageTable, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 228, frmMsg)
+                Answer = CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.AppMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 228, frmMsg)
             Else
                 Answer = MsgBoxResult.Yes
             End If
@@ -260,18 +260,18 @@ Partial Public Class frmTrasTable
             If Answer = MsgBoxResult.Yes Then
                 ' SelectedSRecordAddress starts equal to the stored index and is what gets saved
                 ' on success, so the next save starts from it.
-                If TalvaLor.CalibrationModule.SalvaBufferSRecord(StrFileExt, address_start, address_stop, configdata, Parameter_ID, StrFileName, ReturnedSRecordAddress, SelectedSRecordAddress, FileAlreadyExist, ExtraMessage, MessageTexts.DialogTexts.CurrentLanguage, PriteVia.StartupModule.LanguageCode, True) = True Then
+                If TalvaLor.CalibrationModule.SalvaBufferSRecord(StrFileExt, address_start, address_stop, configdata, Parameter_ID, StrFileName, ReturnedSRecordAddress, SelectedSRecordAddress, FileAlreadyExist, ExtraMessage, MessageTexts.DialogTexts.AppMenuFile, PriteVia.StartupModule.LanguageCode, True) = True Then
 
                     ' Str adds a leading space to positive numbers (Str(2) gives " 2"); Val at the
                     ' load step ignores it, so the stored index reads back as the same number.
-                    Call PriteVia.StartupModule.SharedData.Salva_Settaggi(PriteVia.StartupModule.RemoteDeviceManager, PriteVia.StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedDeviceType, "SRecordAddressSpace", "Index", Str(SelectedSRecordAddress), False, False)
+                    Call PriteVia.StartupModule.SharedData.Salva_Settaggi(PriteVia.StartupModule.RemoteDeviceManager, PriteVia.StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "SRecordAddressSpace", "Index", Str(SelectedSRecordAddress), False, False)
                     ApplicationContext.ConfigLocations.RefreshLastUsedFilesConfigurationMenu(StrFileName)
                 Else
                     ' Only a failure with FileAlreadyExist set shows message 225; other failures
                     ' show nothing here.
                     If FileAlreadyExist Then
                         Dim frmMsg() As String = {ExtraMessage}
-                        ControlHelper.MessageBoxHelper.WriteMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.CurrentLanguage, MessageTexts.DialogTexts.MessageTable, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.Critical, 225, frmMsg)
+                        CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.AppMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.Critical, 225, frmMsg)
 
                     End If
                 End If
@@ -280,7 +280,7 @@ Partial Public Class frmTrasTable
         Else
             ' Message 226 appears only when oo is False; with oo True the failure is silent here.
             If (oo = False) Then
-                Dim frmMsg() As String = {} : ControlHelper.MessageBoxHelper.WriteMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.CurrentLanguage, MessageTexts.DialogTexts.MessageTable, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.Critical, 226, frmMsg)
+                Dim frmMsg() As String = {} : CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.AppMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.Critical, 226, frmMsg)
             End If
         End If
 
@@ -319,27 +319,27 @@ Partial Public Class frmTrasTable
             Dim ExtraMessage As String
             Dim Answer As MsgBoxResult
 
-            ReturnedSRecordAddress = CInt(Val(PriteVia.StartupModule.SharedData.Carica_Settaggi(PriteVia.StartupModule.RemoteDeviceManager, PriteVia.StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedDeviceType, "SRecordAddressSpace", "Index", False)))
+            ReturnedSRecordAddress = CInt(Val(PriteVia.StartupModule.SharedData.Carica_Settaggi(PriteVia.StartupModule.RemoteDeviceManager, PriteVia.StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "SRecordAddressSpace", "Index", False)))
             SelectedSRecordAddress = ReturnedSRecordAddress
             FileAlreadyExist = False
             ExtraMessage = ""
 
             If ((address_stop - address_start) + 1 < configdata.Length) Then
                 Dim frmMsg() As String = {Str((address_stop - address_start) + 1), Str(configdata.Length)}
-                Answer = ControlHelper.MessageBoxHelper.WriteMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.CurrentLanguage, MessageTexts.DialogTexts.MessageTable, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 228, frmMsg)
+                Answer = CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.AppMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 228, frmMsg)
             Else
                 Answer = MsgBoxResult.Yes
             End If
 
             If Answer = MsgBoxResult.Yes Then
-                If TalvaLor.CalibrationModule.SalvaBufferSRecord(StrFileExt, address_start, address_stop, configdata, Parameter_ID, StrFileName, ReturnedSRecordAddress, SelectedSRecordAddress, FileAlreadyExist, ExtraMessage, MessageTexts.DialogTexts.CurrentLanguage, PriteVia.StartupModule.LanguageCode, True) = True Then
+                If TalvaLor.CalibrationModule.SalvaBufferSRecord(StrFileExt, address_start, address_stop, configdata, Parameter_ID, StrFileName, ReturnedSRecordAddress, SelectedSRecordAddress, FileAlreadyExist, ExtraMessage, MessageTexts.DialogTexts.AppMenuFile, PriteVia.StartupModule.LanguageCode, True) = True Then
 
-                    Call PriteVia.StartupModule.SharedData.Salva_Settaggi(PriteVia.StartupModule.RemoteDeviceManager, PriteVia.StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.SelectedDeviceType, "SRecordAddressSpace", "Index", Str(SelectedSRecordAddress), False, False)
+                    Call PriteVia.StartupModule.SharedData.Salva_Settaggi(PriteVia.StartupModule.RemoteDeviceManager, PriteVia.StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "SRecordAddressSpace", "Index", Str(SelectedSRecordAddress), False, False)
                     ApplicationContext.ConfigLocations.RefreshLastUsedFilesConfigurationMenu(StrFileName)
                 Else
                     If FileAlreadyExist Then
                         Dim frmMsg() As String = {ExtraMessage}
-                        ControlHelper.MessageBoxHelper.WriteMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.CurrentLanguage, MessageTexts.DialogTexts.MessageTable, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.Critical, 225, frmMsg)
+                        CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.AppMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.Critical, 225, frmMsg)
 
                     End If
                 End If
@@ -347,7 +347,7 @@ Partial Public Class frmTrasTable
 
         Else
             If (oo = False) Then
-                Dim frmMsg() As String = {} : ControlHelper.MessageBoxHelper.WriteMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.CurrentLanguage, MessageTexts.DialogTexts.MessageTable, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.Critical, 226, frmMsg)
+                Dim frmMsg() As String = {} : CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.AppMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.Critical, 226, frmMsg)
             End If
 
         End If

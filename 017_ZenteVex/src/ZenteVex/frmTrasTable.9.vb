@@ -92,7 +92,7 @@ Partial Public Class frmTrasTable
                 If Not (drCh.Length = 0 Or Not memroy_map.Columns.Contains("SRecordStartAddress") Or Not memroy_map.Columns.Contains("SRecordMaxSize") Or Not memroy_map.Columns.Contains("SRecordFill")) Then
                     currentrow = 0
                     Dim lungh_mem As UInt64
-                    Dim controllo_Disp_flash As AddressS = StartupModule.XA_list(0).ECTCommObj.Get_XA_AMMStartAddress(MainFormController._isDeviceMode, Mappa_directory, drCh(currentrow), "SRecordStartAddress")
+                    Dim controllo_Disp_flash As AddressS = StartupModule.ServerNodes(0).ECTCommObj.Get_XA_AMMStartAddress(MainFormController._isDeviceMode, Mappa_directory, drCh(currentrow), "SRecordStartAddress")
 
                     ' Start is written here, before the size and fill checks, so the caller can
                     ' see it changed even when False is returned.
@@ -164,7 +164,7 @@ Partial Public Class frmTrasTable
 
                             Dim riceviIndirizziPerSalvataggio As New CalneZa.FrmListaStringhePlain
 
-                            Carico_lingua_form(DialogTexts.campo_da_selezionare, StartupModule.LanguageCode, riceviIndirizziPerSalvataggio, "frmListaStringhePlain", False)
+                            Carico_lingua_form(DialogTexts.AppMenuFile, StartupModule.LanguageCode, riceviIndirizziPerSalvataggio, "frmListaStringhePlain", False)
                             riceviIndirizziPerSalvataggio.SearchVisible = False
                             riceviIndirizziPerSalvataggio.My_MultiSelectFlag = False
                             riceviIndirizziPerSalvataggio.My_RecordsCount = 0
@@ -269,12 +269,12 @@ Partial Public Class frmTrasTable
 
 
     Private Sub OnGridBeforeExpand(ByVal sender As Object, ByVal e As DevComponents.DotNetBar.SuperGrid.GridBeforeExpandEventArgs) Handles TreeDirectoryControl.BeforeExpand
-        MessageBoxHelper.TreeViewOnBeforeExpand(sender, e)
+        CalneZa.MessageModule.MessageBoxHelper.HandleBeforeExpand(sender, e)
     End Sub
 
     Private Sub OnGridCellActivated(ByVal sender As Object, ByVal e As DevComponents.DotNetBar.SuperGrid.GridCellActivatedEventArgs) Handles TreeDirectoryControl.CellActivated
 
-        NavigateToDirectory(MessageBoxHelper.SelectedItemGrid(TreeDirectoryControl))
+        NavigateToDirectory(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl))
     End Sub
 
 
@@ -295,7 +295,7 @@ Partial Public Class frmTrasTable
 
             UpdateTransferView(False)
 
-            MessageBoxHelper.CollapseAll(TreeDirectoryControl)
+            CalneZa.MessageModule.MessageBoxHelper.CollapseAll(TreeDirectoryControl)
             TreeDirectoryControl.Enabled = True
             ' A focus failure is only logged, because navigation has already completed at this
             ' point.
@@ -318,10 +318,10 @@ Partial Public Class frmTrasTable
         If indirizzo.Enabled Then
             If e.KeyCode = System.Windows.Forms.Keys.Enter Then
                 If Directory.Exists(indirizzo.Text) Then
-                    If MessageBoxHelper.Treeviewselectitem(TreeDirectoryControl, indirizzo.Text) Then
+                    If CalneZa.MessageModule.MessageBoxHelper.SelectPath(TreeDirectoryControl, indirizzo.Text) Then
                         ' The tree's selected path is used instead of the typed text, so the
                         ' address follows the tree's form of the folder name.
-                        NavigateToDirectory(MessageBoxHelper.SelectedItemGrid(TreeDirectoryControl))
+                        NavigateToDirectory(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl))
 
 
                     End If
@@ -340,8 +340,8 @@ Partial Public Class frmTrasTable
     ''' </summary>
     Private Sub SyncAddressWithTree(ByVal sender As Object, ByVal e As System.EventArgs) Handles indirizzo.LostFocus
         If indirizzo.Enabled Then
-            If indirizzo.Text.ToUpper <> MessageBoxHelper.SelectedItemGrid(TreeDirectoryControl).ToUpper Then
-                indirizzo.Text = MessageBoxHelper.SelectedItemGrid(TreeDirectoryControl)
+            If indirizzo.Text.ToUpper <> CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl).ToUpper Then
+                indirizzo.Text = CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl)
                 validazione_indirizzo()
             End If
         End If
@@ -359,7 +359,7 @@ Partial Public Class frmTrasTable
     ''' keeps watching its previous folder.
     ''' </summary>
     Public Function validazione_indirizzo() As Boolean
-        If indirizzo.Text.ToUpper = MessageBoxHelper.SelectedItemGrid(TreeDirectoryControl).ToUpper Then
+        If indirizzo.Text.ToUpper = CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl).ToUpper Then
             indirizzo.BackColor = Color.White
             AppForms.AppContext.MainFormContainer.frmMDI.GetFileWatcher().EnableRaisingEvents = False
 
@@ -712,7 +712,7 @@ Partial Public Class frmTrasTable
 
 
     Public Sub TreeDirectoryControl_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TreeDirectoryControl.KeyDown
-        MessageBoxHelper.treeviewKeydown(sender, e)
+        CalneZa.MessageModule.MessageBoxHelper.HandleTreeKeyDown(sender, e)
     End Sub
 
 
@@ -721,7 +721,7 @@ Partial Public Class frmTrasTable
     ''' </summary>
     Private Sub SyncTreeToAddress(ByVal sender As Object, ByVal e As System.EventArgs) Handles TreeDirectoryControl.VisibleChanged
         If TreeDirectoryControl.Visible Then
-            MessageBoxHelper.Treeviewselectitem(TreeDirectoryControl, indirizzo.Text)
+            CalneZa.MessageModule.MessageBoxHelper.SelectPath(TreeDirectoryControl, indirizzo.Text)
         End If
     End Sub
 
@@ -736,7 +736,7 @@ Partial Public Class frmTrasTable
 
 
             If Directory.Exists(selecteditem) Then
-                If MessageBoxHelper.Treeviewselectitem(TreeDirectoryControl, selecteditem) Then
+                If CalneZa.MessageModule.MessageBoxHelper.SelectPath(TreeDirectoryControl, selecteditem) Then
                     NavigateToDirectory(selecteditem)
 
 

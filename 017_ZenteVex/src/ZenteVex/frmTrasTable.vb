@@ -22,7 +22,7 @@ Partial Public Class frmTrasTable
         ' The data folder is derived from the menu id that opened this screen.
         _dataFolder = DorroLio.EFIDbModule.Trasforma_CallerName(id_menu)
         _hasNoChildren = False
-        Carico_lingua_form(DialogTexts.FormLanguage, StartupModule.LanguageCode, Me, Me.Name, False)
+        Carico_lingua_form(DialogTexts.AppMenuFile, StartupModule.LanguageCode, Me, Me.Name, False)
         'N.B.: nella collection deve esistere il dominio specificato dalla variabile DOMINIO che contiene il nome del caller
         AppForms.AppContext.MainFormContainer.frmMDI.Title.Text = DeviceGridHelper.GetLocalizedMenuText("frmMainMenu", id_menu, Nothing)
 
@@ -83,7 +83,7 @@ Partial Public Class frmTrasTable
         ' ItemCheck is raised before the item's checked state changes, so the list still shows the
         ' old state while this handler runs.
         ListaDestTab.SelectedIndex = e.Index
-        MessageBoxHelper.CheckOnlyOne(ListaDestTab)
+        CalneZa.MessageModule.MessageBoxHelper.CheckOnlyOne(ListaDestTab)
         Call UpdateTransferView(False)
         ' The list is re-enabled only after the transfer view has been updated.
         ListaDestTab.Enabled = True
@@ -105,8 +105,8 @@ Partial Public Class frmTrasTable
         ' This runs before the file checks, so it happens even when the save is then abandoned.
         LoadDeviceData(ProgrammingConstants.SessionTag)
         nome_file_bin = GetSelectedBinName()
-        devname = MessageBoxHelper.GetDirectoryPath(TreeDirectoryControl)
-        Dim nome_file_bin_full As String = MessageBoxHelper.NormalizeSlash(devname & "\" & nome_file_bin)
+        devname = CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl)
+        Dim nome_file_bin_full As String = CalneZa.MessageModule.MessageBoxHelper.NormalizeSlash(devname & "\" & nome_file_bin)
 
         ' A missing file only raises the notifier flag and returns, with no message here. This is
         ' also the path taken when no row is selected, because the name is then "" and only the
@@ -126,7 +126,7 @@ Partial Public Class frmTrasTable
             If (tm.ElapsedMilliseconds > _waitTimeoutMs) Then
                 Dim args(0) As String
                 args(0) = nome_file_bin_full
-                MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.FormLanguage, DialogTexts.CommonMessages, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 103, args)
+                CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 103, args)
                 Exit Sub
             End If
         Loop While CalneZa.FileModule.FileIsInUse(nome_file_bin_full)
@@ -134,7 +134,7 @@ Partial Public Class frmTrasTable
         Dim myHdrCptInfo As String = ""
         Dim allDbRows As New List(Of String)
 
-        ok = ApplicationContext.ConfigLocations.FileSystemManager.Gestione_frmTrasTable_SAVE_FIRMWARE_NK(AppForms.AppContext.MainFormContainer.frmMDI,
+        ok = ApplicationContext.ConfigLocations.ProgramManager.Gestione_frmTrasTable_SAVE_FIRMWARE_NK(AppForms.AppContext.MainFormContainer.frmMDI,
                                                        False,
                                                        DeviceType.NK,
                                                        ProgrammingConstants.SharedDataSet,
@@ -150,7 +150,7 @@ Partial Public Class frmTrasTable
         If ok Then
             ' myHdrCptInfo is later used as the path of the saved file, and its extension chooses
             ' the S19 suffix.
-            ApplicationContext.ConfigLocations.RegisterSavedFile(myHdrCptInfo)
+            ApplicationContext.ConfigLocations.RefreshLastUsedFilesConfigurationMenu(myHdrCptInfo)
             Dim file_ext As String = Path.GetExtension(nome_file_bin)
             ' An empty extension or a lone "." is left as it is. Only ".xxx" is stripped and
             ' uppercased.
@@ -190,7 +190,7 @@ Partial Public Class frmTrasTable
         End If
 
         ' The file lists and transfer view are refreshed whether or not the save succeeded.
-        Call RefreshFileLists(MessageBoxHelper.GetDirectoryPath(TreeDirectoryControl))
+        Call RefreshFileLists(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl))
         Call UpdateTransferView(False)
     End Sub
 
@@ -234,7 +234,7 @@ Partial Public Class frmTrasTable
 
         Dim row As Integer
         ' GetSelectedRowIndex returning False means no selected row, and the caller then gets "".
-        If MessageBoxHelper.GetSelectedRowIndex(ListaBin, CStr(ListaBin.Tag), 1, row) = False Then
+        If CalneZa.MessageModule.MessageBoxHelper.SelectRowByValue(ListaBin, CStr(ListaBin.Tag), 1, row) = False Then
             GetSelectedBinName = ""
             Exit Function
         End If
@@ -247,7 +247,7 @@ Partial Public Class frmTrasTable
     Private Function GetSelectedFileName(ByVal sender As DataGridView) As String
 
         Dim row As Integer
-        If MessageBoxHelper.GetSelectedRowIndex(sender, CStr(sender.Tag), 1, row) = False Then
+        If CalneZa.MessageModule.MessageBoxHelper.SelectRowByValue(sender, CStr(sender.Tag), 1, row) = False Then
             GetSelectedFileName = ""
             Exit Function
         End If
@@ -286,8 +286,8 @@ Partial Public Class frmTrasTable
 
         LoadDeviceData(ProgrammingConstants.SessionTag)
         NomeFilesulPC = GetSelectedFileName(dataGrid)
-        DirStr = MessageBoxHelper.GetDirectoryPath(TreeDirectoryControl)
-        NomeFileBin = MessageBoxHelper.NormalizeSlash(DirStr & "\" & NomeFilesulPC)
+        DirStr = CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl)
+        NomeFileBin = CalneZa.MessageModule.MessageBoxHelper.NormalizeSlash(DirStr & "\" & NomeFilesulPC)
 
         If Not IO.File.Exists(NomeFileBin) Then
             App.Notifications.MainMenuNotifier.FlagSeven = True
@@ -301,7 +301,7 @@ Partial Public Class frmTrasTable
             If (tm.ElapsedMilliseconds > _waitTimeoutMs) Then
                 Dim args(0) As String
                 args(0) = NomeFileBin
-                MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.FormLanguage, DialogTexts.CommonMessages, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 103, args)
+                CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 103, args)
                 Exit Sub
             End If
         Loop While CalneZa.FileModule.FileIsInUse(NomeFileBin)
@@ -318,7 +318,7 @@ Partial Public Class frmTrasTable
             Dim NomeFileSacrificioSavePrimaClonazione As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.IO.Path.GetRandomFileName)
 
             Dim calObj As TalvaLor.Calibration = New TalvaLor.Calibration(
-                StartupModule.DefaultLanguageId, StartupModule.DeviceConnections(0).ECTCommObj, StartupModule.IsUpdateAvailable, StartupModule.SharedData, StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.Platform) With {.Requested_Calibration_Type_assignment = index_table}
+                StartupModule.DefaultLanguageId, StartupModule.ServerNodes(0).ECTCommObj, StartupModule.IsUpdateAvailable, StartupModule.SharedData, StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.DevicesRootPath) With {.Requested_Calibration_Type_assignment = index_table}
 
             calObj.BasicCalibrationInfo.Devicename = StartupModule.CurrentDeviceId
             calObj.BasicCalibrationInfo.TabelType = CalibrazioneAssoluta_TabelType.BinData
@@ -336,7 +336,7 @@ Partial Public Class frmTrasTable
                 '
                 ' SAVE MAP_NK --> TEMP\FILENAME.CPT
                 Dim allDbRows As New List(Of String)
-                ok = ApplicationContext.ConfigLocations.FileSystemManager.Gestione_frmTrasTable_SAVE_MAP_NK(AppForms.AppContext.MainFormContainer.frmMDI,
+                ok = ApplicationContext.ConfigLocations.ProgramManager.Gestione_frmTrasTable_SAVE_MAP_NK(AppForms.AppContext.MainFormContainer.frmMDI,
                                                        False,
                                                        DeviceType.NK,
                                                        ProgrammingConstants.SharedDataSet,
@@ -352,7 +352,7 @@ Partial Public Class frmTrasTable
                 If ok = True Then
                     ' NomeFilesulDev is used as the path of the saved .HDR or .CPT file for the
                     ' S19 conversion.
-                    ApplicationContext.ConfigLocations.RegisterSavedFile(NomeFilesulDev)
+                    ApplicationContext.ConfigLocations.RefreshLastUsedFilesConfigurationMenu(NomeFilesulDev)
                     Dim file_ext As String = Path.GetExtension(NomeFilesulPC)
                     If file_ext.Length > 1 Then
                         file_ext = file_ext.Substring(1, file_ext.Length() - 1).ToUpper()
@@ -397,10 +397,10 @@ Partial Public Class frmTrasTable
         If MainFormController.ConnectToServer(False) = MsgBoxResult.Cancel Then Exit Sub
         ' The control stays disabled while the upload runs, which blocks other clicks.
         Me.Enabled = False
-        DeviceUiServices.BusyIndicator.StartBusy(MyTimer)
+        DeviceUiServices.BusyIndicator.Start(MyTimer)
 
         Call RunCalibrationUpload(False)
-        DeviceUiServices.BusyIndicator.StopBusy(MyTimer)
+        DeviceUiServices.BusyIndicator.Stop(MyTimer)
         Me.Enabled = True
     End Sub
 
@@ -416,20 +416,20 @@ Partial Public Class frmTrasTable
         ' Without the firmware flag, the message appears only when an interface is connected or
         ' the device is on Ethernet. Otherwise the click does nothing.
         If Not DongleStartup.CommandFlags.FirmwareEnabled Then
-            If StartupModule.DeviceConnections(0).ECTCommObj.SCO_InterfacciaCollegata() Or
+            If StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or
                 MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId) Then
                 Dim args(0) As String
                 args(0) = "Send Firmware"
-                DeviceGridHelper.ShowLocalizedMessage(DialogTexts.FormLanguage, DialogTexts.CommonMessages, StartupModule.LanguageCode, args)
+                DeviceGridHelper.ShowLocalizedMessage(DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, args)
                 Exit Sub
             End If
         Else
             Me.Enabled = False
-            DeviceUiServices.BusyIndicator.StartBusy(MyTimer)
+            DeviceUiServices.BusyIndicator.Start(MyTimer)
             ' Device data is reloaded before the upload so that it uses the current session.
             LoadDeviceData(ProgrammingConstants.SessionTag)
             Call RunCalibrationUpload(False)
-            DeviceUiServices.BusyIndicator.StopBusy(MyTimer)
+            DeviceUiServices.BusyIndicator.Stop(MyTimer)
             Me.Enabled = True
         End If
 

@@ -134,9 +134,9 @@ Module MenuNavigator
                     ' With no memory areas defined, message 99 is shown and False is returned
                     ' without closing the current page.
                     If MemoryAreaHelper.CountMemoryAreas() = 0 Then
-                        MessageBoxHelper.View_MsgBox(AppContext.MainFormContainer.frmMDI,
-                                                    DialogTexts.LanguageData,
-                                                    DialogTexts.MessageFormName,
+                        CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppContext.MainFormContainer.frmMDI,
+                                                    DialogTexts.AppMenuFile,
+                                                    DialogTexts.CommonMenuFile,
                                                     StartupModule.LanguageCode,
                                                     MsgBoxStyle.OkOnly,
                                                     99,
@@ -375,7 +375,7 @@ Module MenuNavigator
         ' CurrentMenuKey, to the settings file under "MemoryInterface"/"CurrentPage", and to the
         ' memory interface store.
         CurrentMenuKey = LevelRequested
-        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.SettingsFilePath, "MemoryInterface", "CurrentPage", LevelRequested, Nothing, False)
+        StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, "MemoryInterface", "CurrentPage", LevelRequested, Nothing, False)
         MemoryInterfaceStore.ExportPage(LevelRequested)
         AppContext.MainFormContainer.frmMDI.[Select]()
         Cursor.Current = System.Windows.Forms.Cursors.[Default]
@@ -435,7 +435,7 @@ Module MenuNavigator
         Else
             ' With the panel empty, the stored current page is reset to an empty string in both
             ' the settings file and the memory interface store.
-            StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.SettingsFilePath, "MemoryInterface", "CurrentPage", "", Nothing, False)
+            StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, "MemoryInterface", "CurrentPage", "", Nothing, False)
             MemoryInterfaceStore.ExportPage("")
         End If
     End Sub
@@ -499,7 +499,7 @@ Module MenuNavigator
         StartupModule.LanguageCode = "L" & Trim(Str(StartupModule.DefaultLanguageId))
         ' The main form is translated before UpdateMenuVisibility, which translates the menu
         ' entries again with the new code.
-        Carico_lingua_form(DialogTexts.LanguageData, StartupModule.LanguageCode, AppContext.MainFormContainer.frmMDI, AppContext.MainFormContainer.frmMDI.Name, False)
+        Carico_lingua_form(DialogTexts.AppMenuFile, StartupModule.LanguageCode, AppContext.MainFormContainer.frmMDI, AppContext.MainFormContainer.frmMDI.Name, False)
         UpdateMenuVisibility()
         StartupModule.ShowUserFileStatus()
     End Sub
@@ -533,27 +533,27 @@ Module MenuNavigator
     End Sub
 
     Sub LocalizeDropDownButton(ByVal LevelL As String, ByVal RefMenu As ToolStripDropDownButton)
-        RefMenu.Text = CalneZa.EvneZa.GetMenuItem(DialogTexts.LanguageData, LevelL, StartupModule.LanguageCode, RefMenu.Tag, "", Nothing, Nothing)
+        RefMenu.Text = CalneZa.EvneZa.GetMenuItem(DialogTexts.AppMenuFile, LevelL, StartupModule.LanguageCode, RefMenu.Tag, "", Nothing, Nothing)
     End Sub
     ''' <summary>
     ''' Every "&amp;" is removed from the translated text before Addstring is appended, so mnemonic
     ''' markers do not appear in the tooltip.
     ''' </summary>
     Sub SetButtonTooltip(ByVal LevelL As String, ByVal RefMenu As DevComponents.DotNetBar.ButtonItem, ByVal Addstring As String)
-        RefMenu.Tooltip = Replace(CalneZa.EvneZa.GetMenuItem(DialogTexts.LanguageData, LevelL, StartupModule.LanguageCode, RefMenu.Tag, "", Nothing, Nothing), "&", "") & Addstring
+        RefMenu.Tooltip = Replace(CalneZa.EvneZa.GetMenuItem(DialogTexts.AppMenuFile, LevelL, StartupModule.LanguageCode, RefMenu.Tag, "", Nothing, Nothing), "&", "") & Addstring
     End Sub
     ''' <summary>
     ''' As with the tooltip, "&amp;" is stripped here. The ToolStrip versions below keep it in the
     ''' text.
     ''' </summary>
     Sub LocalizeButtonItem(ByVal LevelL As String, ByVal RefMenu As DevComponents.DotNetBar.ButtonItem)
-        RefMenu.Text = Replace(CalneZa.EvneZa.GetMenuItem(DialogTexts.LanguageData, LevelL, StartupModule.LanguageCode, RefMenu.Tag, "", Nothing, Nothing), "&", "")
+        RefMenu.Text = Replace(CalneZa.EvneZa.GetMenuItem(DialogTexts.AppMenuFile, LevelL, StartupModule.LanguageCode, RefMenu.Tag, "", Nothing, Nothing), "&", "")
     End Sub
     Sub LocalizeMenuItem(ByVal LevelL As String, ByVal RefMenu As ToolStripMenuItem)
-        RefMenu.Text = CalneZa.EvneZa.GetMenuItem(DialogTexts.LanguageData, LevelL, StartupModule.LanguageCode, RefMenu.Tag, "", Nothing, Nothing)
+        RefMenu.Text = CalneZa.EvneZa.GetMenuItem(DialogTexts.AppMenuFile, LevelL, StartupModule.LanguageCode, RefMenu.Tag, "", Nothing, Nothing)
     End Sub
     Sub LocalizeToolStripButton(ByVal LevelL As String, ByVal RefMenu As ToolStripButton)
-        RefMenu.Text = CalneZa.EvneZa.GetMenuItem(DialogTexts.LanguageData, LevelL, StartupModule.LanguageCode, RefMenu.Tag, "", Nothing, Nothing)
+        RefMenu.Text = CalneZa.EvneZa.GetMenuItem(DialogTexts.AppMenuFile, LevelL, StartupModule.LanguageCode, RefMenu.Tag, "", Nothing, Nothing)
     End Sub
 
 End Module
