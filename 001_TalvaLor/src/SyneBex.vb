@@ -180,6 +180,13 @@ Public Class SyneBex
         DLL = -1000
         CAUSA_INDETERMINATA = 100
         CHECKSUM_ERRATA = 101
+        ' The programmer's (017) names: an unknown cause, the network, and causes this client never
+        ' detects (serial port, locked PC, software dongle).
+        SCONOSCIUTO = CAUSA_INDETERMINATA
+        RETE = COMUNICAZIONE
+        PORTA_SERIALE = 102
+        PC_BLOCCATO = 103
+        SOFTDOG = 104
     End Enum
 
     ''' <summary>

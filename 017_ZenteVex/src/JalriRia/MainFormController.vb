@@ -114,32 +114,32 @@ Module MainFormController
             CalneZa.FormAndControlModule.TryTopAlignment(frmMDI, MainMenuNotifier.CounterTwo)
             ' After each alignment change, the page from the saved "CurrentPage" setting is
             ' exported again.
-            App.MemoryInterface.MemoryInterfaceStore.ExportPage(SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, SettingsFilePath, "MemoryInterface", "CurrentPage", False))
+            App.MemoryInterface.MemoryInterfaceStore.ExportPage(SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, ConfigLocations.UserFileName, "MemoryInterface", "CurrentPage", False))
         End If
         If (MainMenuNotifier.FlagFour = True) Then
             MainMenuNotifier.FlagFour = False
             CalneZa.FormAndControlModule.TryLeftAlignment(frmMDI, MainMenuNotifier.CounterThree)
-            App.MemoryInterface.MemoryInterfaceStore.ExportPage(SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, SettingsFilePath, "MemoryInterface", "CurrentPage", False))
+            App.MemoryInterface.MemoryInterfaceStore.ExportPage(SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, ConfigLocations.UserFileName, "MemoryInterface", "CurrentPage", False))
         End If
         If (MainMenuNotifier.FlagFive = True) Then
             MainMenuNotifier.FlagFive = False
             CalneZa.FormAndControlModule.TryHeightAlignment(frmMDI, MainMenuNotifier.CounterFour)
-            App.MemoryInterface.MemoryInterfaceStore.ExportPage(SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, SettingsFilePath, "MemoryInterface", "CurrentPage", False))
+            App.MemoryInterface.MemoryInterfaceStore.ExportPage(SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, ConfigLocations.UserFileName, "MemoryInterface", "CurrentPage", False))
         End If
         If (MainMenuNotifier.FlagSix = True) Then
             MainMenuNotifier.FlagSix = False
             CalneZa.FormAndControlModule.TryWidthAlignment(frmMDI, MainMenuNotifier.CounterFive)
-            App.MemoryInterface.MemoryInterfaceStore.ExportPage(SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, SettingsFilePath, "MemoryInterface", "CurrentPage", False))
+            App.MemoryInterface.MemoryInterfaceStore.ExportPage(SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, ConfigLocations.UserFileName, "MemoryInterface", "CurrentPage", False))
         End If
 
         ' The polling timer stays off while ResumeCommunication runs, because that call can loop
-        ' and sleep. It is turned back on below only when BusyTimer is idle; otherwise it stays
+        ' and sleep. It is turned back on below only when DeviceUiServices.BusyIndicator.BusyTimer is idle; otherwise it stays
         ' off after this call returns.
-        frmMDI.GetPollingTimer().Enabled = False
+        frmMDI.MainTime.Enabled = False
 
         ResumeCommunication()
-        If Not (BusyTimer.Enabled = True) Then
-            frmMDI.GetPollingTimer().Enabled = True
+        If Not (DeviceUiServices.BusyIndicator.BusyTimer.Enabled = True) Then
+            frmMDI.MainTime.Enabled = True
             If MainMenuNotifier.FlagEight = True Then
                 MainMenuNotifier.FlagEight = False
                 MenuNavigator.ChangeLanguage(MainMenuNotifier.ShortValueOne)
@@ -195,7 +195,7 @@ Module MainFormController
         If (_isDeviceMode = True) Then
             If _lineState <> 1 Then
                 ' Going online sets the polling interval to 150 ms.
-                frmMDI.GetPollingTimer().Interval = 150
+                frmMDI.MainTime.Interval = 150
                 StatusBarUpdater.UpdateConnectionStatus()
                 SetLineStatus(1)
             End If
@@ -718,7 +718,7 @@ Module MainFormController
     Public Sub LoadStartupPage()
         Dim Startup_page As String
 
-        Startup_page = SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, SettingsFilePath, "MemoryInterface", "CurrentPage", False)
+        Startup_page = SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, ConfigLocations.UserFileName, "MemoryInterface", "CurrentPage", False)
 
         ' The page falls back to "programmenu" when the setting is empty or the saved page is not
         ' handled.

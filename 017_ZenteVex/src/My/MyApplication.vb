@@ -209,7 +209,7 @@ Namespace My
             End If
 
             ' Patch to fix issue that window isn't correctly setted visibile and loaded at startup... only workaround founded yet
-            frmMDI.GetStartupTimer().Enabled = True
+            frmMDI.MainTime.Enabled = True
 
         End Sub
 #End Region

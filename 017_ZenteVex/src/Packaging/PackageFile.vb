@@ -296,7 +296,7 @@ Module PackageFile
             ' Messages appear only for a length or checksum mismatch. Every other failure returns
             ' False quietly.
             If nLen <> nExpectedLen Then
-                Messaging.MessageBoxHelper.ShowMessage(frmMDI, Texts.MessageTexts.ReadErrorText, Texts.MessageTexts.ReadErrorCaption, Globals.GlobalData.CurrentLanguage, MsgBoxStyle.OkOnly, 171, Nothing)
+                CalneZa.MessageModule.MessageBoxHelper.ShowMessage(frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 171, Nothing)
             Else
                 lBkPtr = nExpectedLen - 2
                 nCkSumFile = BitConverter.ToUInt16(byFileContent, lBkPtr)
@@ -316,7 +316,7 @@ Module PackageFile
                 nCkSumCalc = BitConverter.ToUInt16(byLV, 0)
 
                 If nCkSumFile <> nCkSumCalc Then
-                    Messaging.MessageBoxHelper.ShowMessage(frmMDI, Texts.MessageTexts.ReadErrorText, Texts.MessageTexts.ReadErrorCaption, Globals.GlobalData.CurrentLanguage, MsgBoxStyle.OkOnly, 172, Nothing)
+                    CalneZa.MessageModule.MessageBoxHelper.ShowMessage(frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 172, Nothing)
                 Else
                     ' Tabella dei record
                     lBkPtr = nNumOffsetsArr(0)

@@ -1103,15 +1103,15 @@ Partial Public Class frmCRPManager
     ''' </summary>
     Public Sub ChiusuraControllo()
 
-        AppForms.AppContext.MainFormContainer.frmMDI.GetFileWatcher().EnableRaisingEvents = False
+        AppForms.AppContext.MainFormContainer.frmMDI.MyFileSystemWatcher().EnableRaisingEvents = False
         indirizzo.Enabled = False
         TreeDirectoryControl.Enabled = False
         ListaDevice.Enabled = False
 
         cancel_search_update_functions()
 
-        If Not AppForms.AppContext.MainFormContainer.frmMDI.GetMainTimer().Enabled Then
-            AppForms.AppContext.MainFormContainer.frmMDI.GetMainTimer().Enabled = True
+        If Not AppForms.AppContext.MainFormContainer.frmMDI.MainTime.Enabled Then
+            AppForms.AppContext.MainFormContainer.frmMDI.MainTime.Enabled = True
         End If
 
 
@@ -1223,9 +1223,9 @@ Partial Public Class frmCRPManager
     Public Function validazione_indirizzo() As Boolean
         If indirizzo.Text.ToUpper = CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl).ToUpper Then
             indirizzo.BackColor = System.Drawing.Color.White
-            AppForms.AppContext.MainFormContainer.frmMDI.GetFileWatcher().EnableRaisingEvents = False
-            AppForms.AppContext.MainFormContainer.frmMDI.GetFileWatcher().Path = indirizzo.Text.ToUpper
-            AppForms.AppContext.MainFormContainer.frmMDI.GetFileWatcher().EnableRaisingEvents = True
+            AppForms.AppContext.MainFormContainer.frmMDI.MyFileSystemWatcher().EnableRaisingEvents = False
+            AppForms.AppContext.MainFormContainer.frmMDI.MyFileSystemWatcher().Path = indirizzo.Text.ToUpper
+            AppForms.AppContext.MainFormContainer.frmMDI.MyFileSystemWatcher().EnableRaisingEvents = True
             Return True
         Else
             indirizzo.BackColor = System.Drawing.Color.Red

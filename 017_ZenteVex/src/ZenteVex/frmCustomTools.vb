@@ -45,7 +45,7 @@ Partial Public Class frmCustomTools
     End Sub
 
     Public Sub ChiusuraControllo()
-        AppForms.AppContext.MainFormContainer.frmMDI.FileSystemWatcher1.EnableRaisingEvents = False
+        AppForms.AppContext.MainFormContainer.frmMDI.MyFileSystemWatcher.EnableRaisingEvents = False
 
         ' Old settings are cleared first, so nothing is stored when no row is selected.
         ProgrammingConstants.ClearSettings(FullDevicePath, "Device")
@@ -64,8 +64,8 @@ Partial Public Class frmCustomTools
         ListaDevice.Enabled = False
         MyTimer.Enabled = False
 
-        If AppForms.AppContext.MainFormContainer.frmMDI.MemViewToolStripMenuItem.Enabled = False Then
-            AppForms.AppContext.MainFormContainer.frmMDI.MemViewToolStripMenuItem.Enabled = True
+        If AppForms.AppContext.MainFormContainer.frmMDI.MainBarLayout.Enabled = False Then
+            AppForms.AppContext.MainFormContainer.frmMDI.MainBarLayout.Enabled = True
         End If
         RaiseEvent CloseMe()
     End Sub

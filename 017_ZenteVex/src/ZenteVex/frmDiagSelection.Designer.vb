@@ -48,7 +48,7 @@ Partial Class frmDiagSelection
         Me.Semaforo = New System.Windows.Forms.PictureBox
         Me.Titolo = New System.Windows.Forms.Label
         Me.ReportGrid = New System.Windows.Forms.DataGridView
-        Me.GetRefreshTimer = New System.Windows.Forms.Timer(Me.components)
+        Me.MyTimer = New System.Windows.Forms.Timer(Me.components)
         Me.Panel2 = New System.Windows.Forms.Panel
         Me._Testo_104 = New System.Windows.Forms.Label
         Me._Textmsg_0 = New System.Windows.Forms.Label
@@ -395,9 +395,9 @@ Partial Class frmDiagSelection
         Me.ReportGrid.StandardTab = True
         Me.ReportGrid.TabIndex = 8
         '
-        'GetRefreshTimer
+        'MyTimer
         '
-        Me.GetRefreshTimer.Interval = 500
+        Me.MyTimer.Interval = 500
         '
         'Panel2
         '
@@ -667,7 +667,7 @@ Partial Class frmDiagSelection
     Public WithEvents Semaforo As System.Windows.Forms.PictureBox
     Public WithEvents Titolo As System.Windows.Forms.Label
     Friend WithEvents ReportGrid As System.Windows.Forms.DataGridView
-    Friend WithEvents GetRefreshTimer As System.Windows.Forms.Timer
+    Friend WithEvents MyTimer As System.Windows.Forms.Timer
     Friend WithEvents Panel2 As System.Windows.Forms.Panel
     Public WithEvents _Testo_104 As System.Windows.Forms.Label
     Public WithEvents _Textmsg_0 As System.Windows.Forms.Label

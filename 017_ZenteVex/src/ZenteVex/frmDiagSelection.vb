@@ -179,7 +179,7 @@ Public Class frmDiagSelection
 
         SelezioneDevice()
 
-        GetRefreshTimer.Enabled = True
+        MyTimer.Enabled = True
     End Sub
 
     ''' <summary>
@@ -188,7 +188,7 @@ Public Class frmDiagSelection
     ''' </summary>
     Sub ChiusuraControllo()
 
-        AppForms.AppContext.MainFormContainer.frmMDI.GetFileWatcher().EnableRaisingEvents = False
+        AppForms.AppContext.MainFormContainer.frmMDI.MyFileSystemWatcher().EnableRaisingEvents = False
 
         Reset_ECU_dopo_Diag()
 
@@ -205,10 +205,10 @@ Public Class frmDiagSelection
 
         ListaDevice.Enabled = False
 
-        GetRefreshTimer.Enabled = False
+        MyTimer.Enabled = False
 
-        If Not AppForms.AppContext.MainFormContainer.frmMDI.GetMainTimer().Enabled Then
-            AppForms.AppContext.MainFormContainer.frmMDI.GetMainTimer().Enabled = True
+        If Not AppForms.AppContext.MainFormContainer.frmMDI.MainTime.Enabled Then
+            AppForms.AppContext.MainFormContainer.frmMDI.MainTime.Enabled = True
         End If
 
         RaiseEvent CloseMe()
@@ -493,7 +493,7 @@ Public Class frmDiagSelection
         ' the report.
         Dim DataAggPar_String As String = ""
 
-        GetRefreshTimer.Enabled = False
+        MyTimer.Enabled = False
 
         ' Report rows are numbered from 0 for each test; AzioneTest increments this before writing
         ' each row.
@@ -744,7 +744,7 @@ Public Class frmDiagSelection
         End If
         dmem.Dispose()
 
-        GetRefreshTimer.Enabled = True
+        MyTimer.Enabled = True
 
     End Sub
 
@@ -776,7 +776,7 @@ Public Class frmDiagSelection
     ''' Every tick retries device selection while no test can start. A device that becomes readable
     ''' therefore enables the panel without a new click.
     ''' </summary>
-    Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles GetRefreshTimer.Tick
+    Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyTimer.Tick
 
         If ListaDevice.Enabled Then
             If Me.ListaDevice.Rows.Count > 0 Then
@@ -793,7 +793,7 @@ Public Class frmDiagSelection
                 App.Notifications.MainMenuNotifier.FlagSeven = True
             End If
         End If
-        StartupModule.AdjustTimerInterval(GetRefreshTimer)
+        StartupModule.AdjustTimerInterval(MyTimer)
 
         '===== PULIZIA INFO ST.BAR =====
         '===============================
@@ -981,10 +981,10 @@ Public Class frmDiagSelection
         ' IniziaTest runs on the UI thread. The control stays disabled and the refresh timer
         ' suspended until it returns.
         Me.Enabled = False
-        DeviceUiServices.BusyIndicator.SuspendTimer(GetRefreshTimer)
+        DeviceUiServices.BusyIndicator.SuspendTimer(MyTimer)
         Call IniziaTest()
 
-        DeviceUiServices.BusyIndicator.ResumeTimer(GetRefreshTimer)
+        DeviceUiServices.BusyIndicator.ResumeTimer(MyTimer)
         Me.Enabled = True
     End Sub
 

@@ -336,7 +336,7 @@ Public Class frmLearn
     ''' </summary>
     Public Sub ChiusuraControllo()
 
-        AppForms.AppContext.MainFormContainer.frmMDI.GetFileWatcher().EnableRaisingEvents = False
+        AppForms.AppContext.MainFormContainer.frmMDI.MyFileSystemWatcher().EnableRaisingEvents = False
 
         ' Salvataggio dei settaggi
         salva_settaggi_learn()
@@ -344,8 +344,8 @@ Public Class frmLearn
         MyTimer.Enabled = False
 
         ' Riabilita il timer principale
-        If Not AppForms.AppContext.MainFormContainer.frmMDI.GetMainTimer().Enabled Then
-            AppForms.AppContext.MainFormContainer.frmMDI.GetMainTimer().Enabled = True
+        If Not AppForms.AppContext.MainFormContainer.frmMDI.MainTime.Enabled Then
+            AppForms.AppContext.MainFormContainer.frmMDI.MainTime.Enabled = True
         End If
 
         ' si disassocia da elenco device
@@ -908,7 +908,7 @@ Public Class frmLearn
 
                     myArr(0) = "Learn"
 
-                    DeviceGridHelper.AbilitaDisabilitaFinestreImpedimenti(DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, myArr)
+                    DeviceGridHelper.ShowAuthorizationFailureMessage(DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, myArr)
 
                 End If
 
@@ -953,7 +953,7 @@ Public Class frmLearn
 
                     myArr(0) = "Learn"
 
-                    DeviceGridHelper.AbilitaDisabilitaFinestreImpedimenti(DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, myArr)
+                    DeviceGridHelper.ShowAuthorizationFailureMessage(DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, myArr)
 
                 End If
 
@@ -993,7 +993,7 @@ Public Class frmLearn
 
                     myArr(0) = "Learn"
 
-                    DeviceGridHelper.AbilitaDisabilitaFinestreImpedimenti(DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, myArr)
+                    DeviceGridHelper.ShowAuthorizationFailureMessage(DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, myArr)
 
                 End If
 

@@ -46,7 +46,7 @@ Public Class frmMemoryDownload
     Public Sub ChiusuraControllo()
         ' The saved device setting is cleared before the current selection is written back under
         ' Caller_Id_menu.
-        AppForms.AppContext.MainFormContainer.frmMDI.GetFileWatcher().EnableRaisingEvents = False
+        AppForms.AppContext.MainFormContainer.frmMDI.MyFileSystemWatcher().EnableRaisingEvents = False
         ProgrammingConstants.ClearSettings(Caller_Id_menu, "Device")
 
         Dim ActRow As Integer
@@ -66,7 +66,7 @@ Public Class frmMemoryDownload
         ' control closes.
         ListaDevice.Enabled = False
         MyTimer.Enabled = False
-        If Not AppForms.AppContext.MainFormContainer.frmMDI.GetMainTimer().Enabled Then AppForms.AppContext.MainFormContainer.frmMDI.GetMainTimer().Enabled = True
+        If Not AppForms.AppContext.MainFormContainer.frmMDI.MainTime.Enabled Then AppForms.AppContext.MainFormContainer.frmMDI.MainTime.Enabled = True
         RaiseEvent CloseMe()
     End Sub
 
@@ -337,7 +337,7 @@ Public Class frmMemoryDownload
         ' interface is connected or the device is on Ethernet.
         If Not CommandFlags.FlagEmulationIsActivated Then
             If StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId) Then
-                DeviceGridHelper.ShowTranslatedMessage(DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, {"Memory download"})
+                DeviceGridHelper.ShowAuthorizationFailureMessage(DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, {"Memory download"})
             End If
         Else
             ' Form, main bar and timer stay disabled for the whole download so neither the user

@@ -59,9 +59,9 @@ Partial Public Class frmReceive
             indirizzo.BackColor = Color.White
             ' The watcher is switched off while its Path changes and back on afterwards, so events
             ' resume only for the new folder.
-            frmMDI.frmMDIFileWatcher.EnableRaisingEvents = False
-            frmMDI.frmMDIFileWatcher.Path = indirizzo.Text.ToUpper
-            frmMDI.frmMDIFileWatcher.EnableRaisingEvents = True
+            frmMDI.MyFileSystemWatcher.EnableRaisingEvents = False
+            frmMDI.MyFileSystemWatcher.Path = indirizzo.Text.ToUpper
+            frmMDI.MyFileSystemWatcher.EnableRaisingEvents = True
             myReturnValue = True
         Else
             indirizzo.BackColor = Color.Red
@@ -91,7 +91,7 @@ Partial Public Class frmReceive
     End Sub
 
     Sub ChiusuraControllo()
-        frmMDI.frmMDIFileWatcher.EnableRaisingEvents = False
+        frmMDI.MyFileSystemWatcher.EnableRaisingEvents = False
         ' The address handlers act only while the box is enabled. Disabling it here keeps a late
         ' LostFocus or Validated from turning the watcher back on during close.
         indirizzo.Enabled = False
@@ -133,8 +133,8 @@ Partial Public Class frmReceive
 
         ListaDevice.Enabled = False
         MyTimer.Enabled = False
-        If frmMDI.PwlFile.Enabled = False Then
-            frmMDI.PwlFile.Enabled = True
+        If frmMDI.MainBarLayout.Enabled = False Then
+            frmMDI.MainBarLayout.Enabled = True
         End If
         ' Raised last, after every setting is saved and the controls are disabled.
         RaiseEvent CloseMe()

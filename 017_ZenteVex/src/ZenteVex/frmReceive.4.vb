@@ -38,7 +38,7 @@ Partial Public Class frmReceive
                     ' ricevi_tabella gets a one-element name array, index 0.
                     ReDim CalibrationTypeName(0)
                     CalibrationTypeName(0) = "Read Main Calibration"
-                    DeviceGridUtilities.DeviceGridHelper.ricevi_tabella(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, CalibrationTypeName)
+                    DeviceGridUtilities.DeviceGridHelper.ShowAuthorizationFailureMessage(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, CalibrationTypeName)
                     Exit Sub
                 End If
             Case 2
@@ -52,7 +52,7 @@ Partial Public Class frmReceive
 
                     ReDim CalibrationTypeName(0)
                     CalibrationTypeName(0) = "Read Learn Calibration"
-                    DeviceGridUtilities.DeviceGridHelper.ricevi_tabella(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, CalibrationTypeName)
+                    DeviceGridUtilities.DeviceGridHelper.ShowAuthorizationFailureMessage(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, CalibrationTypeName)
                     Exit Sub
                 End If
 
@@ -67,7 +67,7 @@ Partial Public Class frmReceive
 
                     ReDim CalibrationTypeName(0)
                     CalibrationTypeName(0) = "Read Setup Calibration"
-                    DeviceGridUtilities.DeviceGridHelper.ricevi_tabella(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, CalibrationTypeName)
+                    DeviceGridUtilities.DeviceGridHelper.ShowAuthorizationFailureMessage(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, CalibrationTypeName)
                     Exit Sub
                 End If
         End Select
@@ -77,9 +77,9 @@ Partial Public Class frmReceive
             ' are released in reverse order after it.
             Me.Enabled = False
             AppForms.AppContext.MainFormContainer.frmMDI.MainBarLayout.Enabled = False  '' Disable input from forms
-            GetRefreshTimer().Enabled = False
+            MyTimer.Enabled = False
             Gestione_frmReceive_ricevi_tabella(False)
-            GetRefreshTimer().Enabled = True
+            MyTimer.Enabled = True
             AppForms.AppContext.MainFormContainer.frmMDI.MainBarLayout.Enabled = True  '' Re-enable input from forms
             Me.Enabled = True
         End If
@@ -131,7 +131,7 @@ Partial Public Class frmReceive
             App.Notifications.MainMenuNotifier.FlagSeven = True
         End If
 
-        PriteVia.StartupModule.AdjustTimerInterval(GetRefreshTimer())
+        PriteVia.StartupModule.AdjustTimerInterval(MyTimer)
         If info.Items.Count > 0 Then
             ' The status item shows only when all three conditions hold. And evaluates every
             ' operand, unlike AndAlso.

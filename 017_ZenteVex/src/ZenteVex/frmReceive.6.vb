@@ -482,11 +482,11 @@ Partial Public Class frmReceive
                 If indice >= 0 And indice < _entries.Count Then
                     ' The text is set only when it differs, so the same text is not assigned again
                     ' on every mouse move.
-                    If GetToolTip2().GetToolTip(lista) <> _entries(indice) Then
-                        GetToolTip2().SetToolTip(lista, _entries(indice))
+                    If ToolTip1.GetToolTip(lista) <> _entries(indice) Then
+                        ToolTip1.SetToolTip(lista, _entries(indice))
                     End If
                 Else
-                    GetToolTip2().Hide(lista)
+                    ToolTip1.Hide(lista)
                 End If
             End If
         Catch ex As Exception

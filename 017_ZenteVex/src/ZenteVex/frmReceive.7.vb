@@ -59,7 +59,7 @@ Partial Public Class frmReceive
                     ' is connected.
                     If StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId) Then
                         values = New String() {"Read Main Calibration"}
-                        DeviceGridHelper.PackAndSend(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, values)
+                        DeviceGridHelper.ShowAuthorizationFailureMessage(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, values)
                         Exit Sub
                     Else
                         Exit Sub
@@ -71,7 +71,7 @@ Partial Public Class frmReceive
                 If Not DongleStartup.CommandFlags.ReceiveLD_active Then
                     If StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId) Then
                         values = New String() {"Read Learn Calibration"}
-                        DeviceGridHelper.PackAndSend(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, values)
+                        DeviceGridHelper.ShowAuthorizationFailureMessage(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, values)
                         Exit Sub
                     Else
                         Exit Sub
@@ -83,7 +83,7 @@ Partial Public Class frmReceive
                 If Not DongleStartup.CommandFlags.ReceiveMD_active Then
                     If StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId) Then
                         values = New String() {"Read Setup Calibration"}
-                        DeviceGridHelper.PackAndSend(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, values)
+                        DeviceGridHelper.ShowAuthorizationFailureMessage(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, values)
                         Exit Sub
                     Else
                         Exit Sub
@@ -99,11 +99,11 @@ Partial Public Class frmReceive
 
             AppForms.AppContext.MainFormContainer.frmMDI.MainBarLayout.Enabled = False
 
-            GetRefreshTimer().Enabled = False
+            MyTimer.Enabled = False
 
             Gestione_frmReceive_ricevi_tabella(True)
 
-            GetRefreshTimer().Enabled = True
+            MyTimer.Enabled = True
             AppForms.AppContext.MainFormContainer.frmMDI.MainBarLayout.Enabled = True
             Me.Enabled = True
 

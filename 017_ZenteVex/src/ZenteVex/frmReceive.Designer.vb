@@ -15,7 +15,7 @@ Partial Class frmReceive
         Dim DataGridViewCellStyle2 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
         Dim DataGridViewCellStyle3 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
         Dim DataGridViewCellStyle4 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
-        Me.SetGridColumn(New DevComponents.DotNetBar.SuperGrid.GridColumn())
+        Me.GridColumn1 = New DevComponents.DotNetBar.SuperGrid.GridColumn()
         Me.MainLayOut = New System.Windows.Forms.TableLayoutPanel()
         Me.MainSplitContainer = New System.Windows.Forms.SplitContainer()
         Me.TopSplitContainer = New System.Windows.Forms.SplitContainer()
@@ -42,8 +42,8 @@ Partial Class frmReceive
         Me.TestoStato = New System.Windows.Forms.Label()
         Me.info = New System.Windows.Forms.StatusStrip()
         Me.ToolStripStatusLabel1 = New System.Windows.Forms.ToolStripStatusLabel()
-        Me.SetRefreshTimer(New System.Windows.Forms.Timer(Me._components))
-        Me.SetToolTip2(New System.Windows.Forms.ToolTip(Me._components))
+        Me.MyTimer = New System.Windows.Forms.Timer(Me._components)
+        Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me._components)
         Me.MainLayOut.SuspendLayout()
         CType(Me.MainSplitContainer, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.MainSplitContainer.Panel1.SuspendLayout()
@@ -70,8 +70,8 @@ Partial Class frmReceive
         Me.info.SuspendLayout()
         Me.SuspendLayout()
         'Column1
-        Me.GetGridColumn().AutoSizeMode = DevComponents.DotNetBar.SuperGrid.ColumnAutoSizeMode.AllCells
-        Me.GetGridColumn().Name = "Column1"
+        Me.GridColumn1.AutoSizeMode = DevComponents.DotNetBar.SuperGrid.ColumnAutoSizeMode.AllCells
+        Me.GridColumn1.Name = "Column1"
         'MainLayOut
         Me.MainLayOut.ColumnCount = 1
         Me.MainLayOut.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 100.0!))
@@ -200,7 +200,7 @@ Partial Class frmReceive
         Me.TreeDirectoryControl.PrimaryGrid.AllowEdit = False
         Me.TreeDirectoryControl.PrimaryGrid.AllowNullCellMerge = False
         Me.TreeDirectoryControl.PrimaryGrid.ColumnHeader.Visible = False
-        Me.TreeDirectoryControl.PrimaryGrid.Columns.Add(Me.GetGridColumn())
+        Me.TreeDirectoryControl.PrimaryGrid.Columns.Add(Me.GridColumn1)
         Me.TreeDirectoryControl.PrimaryGrid.EnableSelectionBuffering = False
         Me.TreeDirectoryControl.PrimaryGrid.EnterKeySelectsNextRow = False
         Me.TreeDirectoryControl.PrimaryGrid.InitialSelection = DevComponents.DotNetBar.SuperGrid.RelativeSelection.None
@@ -387,7 +387,7 @@ Partial Class frmReceive
         Me.ToolStripStatusLabel1.Name = "ToolStripStatusLabel1"
         Me.ToolStripStatusLabel1.Size = New System.Drawing.Size(0, 17)
         'Timer1
-        Me.GetRefreshTimer().Interval = 2500
+        Me.MyTimer.Interval = 2500
         'frmReceive
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font

@@ -62,7 +62,7 @@ Public Class frmResetDiagnostica
 
     Public Sub ChiusuraControllo()
         ' Free the resources
-        AppForms.AppContext.MainFormContainer.frmMDI.GetFileWatcher().EnableRaisingEvents = False
+        AppForms.AppContext.MainFormContainer.frmMDI.MyFileSystemWatcher().EnableRaisingEvents = False
         MyTimer.Enabled = False
 
         ' The saved selection is cleared first, then written again only when a row is selected and
@@ -87,8 +87,8 @@ Public Class frmResetDiagnostica
 
         ' This panel's own timer is already stopped above. The main form's timer is switched back
         ' on if it was off.
-        If AppForms.AppContext.MainFormContainer.frmMDI.GetMainTimer().Enabled = False Then
-            AppForms.AppContext.MainFormContainer.frmMDI.GetMainTimer().Enabled = True
+        If AppForms.AppContext.MainFormContainer.frmMDI.MainTime.Enabled = False Then
+            AppForms.AppContext.MainFormContainer.frmMDI.MainTime.Enabled = True
         End If
 
         ' Raised last, so the host sees the selection already saved and the timers already

@@ -14,8 +14,8 @@ Public Class frmSetCom
     ''' CloseMe is raised, so listeners of CloseMe see that state already in place.
     ''' </summary>
     Public Sub ChiusuraControllo()
-        frmMDI.FileSystemWatcher.EnableRaisingEvents = False
-        If Not frmMDI.MyTimer.Enabled Then frmMDI.MyTimer.Enabled = True
+        frmMDI.MyFileSystemWatcher.EnableRaisingEvents = False
+        If Not frmMDI.MainTime.Enabled Then frmMDI.MainTime.Enabled = True
         RaiseEvent CloseMe()
     End Sub
     ''' <summary>

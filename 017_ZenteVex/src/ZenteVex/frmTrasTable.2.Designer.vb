@@ -12,7 +12,7 @@ Namespace ZenteVex
             Dim DataGridViewCellStyle2 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
             Dim DataGridViewCellStyle3 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
             Dim DataGridViewCellStyle4 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
-            Me.SetGridColumn1(New DevComponents.DotNetBar.SuperGrid.GridColumn())
+            Me.GridColumn1 = New DevComponents.DotNetBar.SuperGrid.GridColumn()
             Me.MyTimer = New System.Windows.Forms.Timer(Me._components)
             Me.MainContainer = New System.Windows.Forms.SplitContainer()
             Me.SplitFiles = New System.Windows.Forms.SplitContainer()
@@ -57,7 +57,7 @@ Namespace ZenteVex
             Me.info = New System.Windows.Forms.StatusStrip()
             Me.ToolStripStatusLabel1 = New System.Windows.Forms.ToolStripStatusLabel()
             Me.EncryptionKeyTimer = New System.Windows.Forms.Timer(Me._components)
-            Me.SetToolTip1(New System.Windows.Forms.ToolTip(Me._components))
+            Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me._components)
             Me.ListaDevice = New AdvancedDataGridView.TreeGridView()
             CType(Me.MainContainer, System.ComponentModel.ISupportInitialize).BeginInit()
             Me.MainContainer.Panel1.SuspendLayout()
@@ -103,8 +103,8 @@ Namespace ZenteVex
             CType(Me.ListaDevice, System.ComponentModel.ISupportInitialize).BeginInit()
             Me.SuspendLayout()
             'Column1
-            Me.GetGridColumn1().AutoSizeMode = DevComponents.DotNetBar.SuperGrid.ColumnAutoSizeMode.AllCells
-            Me.GetGridColumn1().Name = "Column1"
+            Me.GridColumn1.AutoSizeMode = DevComponents.DotNetBar.SuperGrid.ColumnAutoSizeMode.AllCells
+            Me.GridColumn1.Name = "Column1"
             'MyTimer
             Me.MyTimer.Interval = 2500
             'MainContainer
@@ -172,7 +172,7 @@ Namespace ZenteVex
             Me.TreeDirectoryControl.PrimaryGrid.AllowEdit = False
             Me.TreeDirectoryControl.PrimaryGrid.AllowNullCellMerge = False
             Me.TreeDirectoryControl.PrimaryGrid.ColumnHeader.Visible = False
-            Me.TreeDirectoryControl.PrimaryGrid.Columns.Add(Me.GetGridColumn1())
+            Me.TreeDirectoryControl.PrimaryGrid.Columns.Add(Me.GridColumn1)
             Me.TreeDirectoryControl.PrimaryGrid.EnableSelectionBuffering = False
             Me.TreeDirectoryControl.PrimaryGrid.EnterKeySelectsNextRow = False
             Me.TreeDirectoryControl.PrimaryGrid.InitialSelection = DevComponents.DotNetBar.SuperGrid.RelativeSelection.None

@@ -37,7 +37,7 @@ Partial Public Class frmTrasTable
             If (StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId)) Then
                 '--------------------------------------------
                 Messaggio = New String() {"Send Firmware + Calibration"}
-                DeviceGridHelper.VisualizzaMessaggio(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, Messaggio)
+                DeviceGridHelper.ShowAuthorizationFailureMessage(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, Messaggio)
                 Exit Sub
             End If
         Else
@@ -87,7 +87,7 @@ Partial Public Class frmTrasTable
                     If Not (StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId)) Then Exit Sub
                     '--------------------------------------------
                     Messaggio = New String() {"Send Main Calibration"}
-                    DeviceGridHelper.VisualizzaMessaggio(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, Messaggio)
+                    DeviceGridHelper.ShowAuthorizationFailureMessage(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, Messaggio)
                     Exit Sub
                 End If
             Else
@@ -96,7 +96,7 @@ Partial Public Class frmTrasTable
                     If Not (StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId)) Then Exit Sub
                     '--------------------------------------------
                     Messaggio = New String() {"Send Learn Calibration"}
-                    DeviceGridHelper.VisualizzaMessaggio(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, Messaggio)
+                    DeviceGridHelper.ShowAuthorizationFailureMessage(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, Messaggio)
                     Exit Sub
                 End If
             End If
@@ -107,7 +107,7 @@ Partial Public Class frmTrasTable
                 If Not (StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId)) Then Exit Sub
                 '--------------------------------------------
                 Messaggio = New String() {"Send Setup Calibration"}
-                DeviceGridHelper.VisualizzaMessaggio(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, Messaggio)
+                DeviceGridHelper.ShowAuthorizationFailureMessage(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.LanguageCode, Messaggio)
                 Exit Sub
             End If
         End If

@@ -230,7 +230,7 @@ Partial Public Class frmTrasTable
     Public Sub ChiusuraControllo()
         ' Watcher events stop first, so file changes cannot refresh the lists while the panel
         ' shuts down.
-        AppForms.AppContext.MainFormContainer.frmMDI.FileWatcher.EnableRaisingEvents = False
+        AppForms.AppContext.MainFormContainer.frmMDI.MyFileSystemWatcher.EnableRaisingEvents = False
         indirizzo.Enabled = False
 
         TreeDirectoryControl.Enabled = False
@@ -298,7 +298,7 @@ Partial Public Class frmTrasTable
         End Try
         ' The data set is disposed and the menu panel re-enabled before CloseMe is raised.
         DisposeDataSet()
-        If Not AppForms.AppContext.MainFormContainer.frmMDI.MenuPanel.Enabled Then AppForms.AppContext.MainFormContainer.frmMDI.MenuPanel.Enabled = True
+        If Not AppForms.AppContext.MainFormContainer.frmMDI.MainBarLayout.Enabled Then AppForms.AppContext.MainFormContainer.frmMDI.MainBarLayout.Enabled = True
         RaiseEvent CloseMe()
     End Sub
 #End Region

@@ -361,10 +361,10 @@ Partial Public Class frmTrasTable
     Public Function validazione_indirizzo() As Boolean
         If indirizzo.Text.ToUpper = CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl).ToUpper Then
             indirizzo.BackColor = Color.White
-            AppForms.AppContext.MainFormContainer.frmMDI.GetFileWatcher().EnableRaisingEvents = False
+            AppForms.AppContext.MainFormContainer.frmMDI.MyFileSystemWatcher().EnableRaisingEvents = False
 
-            AppForms.AppContext.MainFormContainer.frmMDI.GetFileWatcher().Path = indirizzo.Text.ToUpper
-            AppForms.AppContext.MainFormContainer.frmMDI.GetFileWatcher().EnableRaisingEvents = True
+            AppForms.AppContext.MainFormContainer.frmMDI.MyFileSystemWatcher().Path = indirizzo.Text.ToUpper
+            AppForms.AppContext.MainFormContainer.frmMDI.MyFileSystemWatcher().EnableRaisingEvents = True
 
             Return True
         Else
@@ -525,7 +525,7 @@ Partial Public Class frmTrasTable
 
     Private Sub OnCommandPanelEnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Button state is recomputed only while the timer runs.
-        If get_MyTimer().Enabled Then
+        If MyTimer.Enabled Then
             UpdateCommandButtonsVisibility()
         End If
     End Sub
@@ -767,12 +767,12 @@ Partial Public Class frmTrasTable
 
                     ' The tooltip is set only when its text changes, so moving within one item
                     ' does not reassign it.
-                    If GetToolTip1().GetToolTip(mylist) <> _destinationTabNames(currentIndex) Then
-                        GetToolTip1().SetToolTip(mylist, _destinationTabNames(currentIndex))
+                    If ToolTip1.GetToolTip(mylist) <> _destinationTabNames(currentIndex) Then
+                        ToolTip1.SetToolTip(mylist, _destinationTabNames(currentIndex))
 
                     End If
                 Else
-                    GetToolTip1().Hide(mylist)
+                    ToolTip1.Hide(mylist)
                 End If
             End If
         Catch ex As Exception

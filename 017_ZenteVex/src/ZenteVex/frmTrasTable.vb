@@ -420,7 +420,7 @@ Partial Public Class frmTrasTable
                 MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId) Then
                 Dim args(0) As String
                 args(0) = "Send Firmware"
-                DeviceGridHelper.ShowLocalizedMessage(DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, args)
+                DeviceGridHelper.ShowAuthorizationFailureMessage(DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, args)
                 Exit Sub
             End If
         Else
