@@ -948,6 +948,14 @@ salta:
 
     End Function
     Public Function Gestione_frmTrasTable_SAVE_FIRMWARE_NK(owner As Form, DaLineaDiComando As Boolean, SerialNumber_DaEsterno As Integer, Tras_database As DataSet, DeviceIsEncrypted As Boolean, NomeCompletoFileDeviceTarget As String, NomeCompletoFileBinario As String, ByRef NomeFinaleImposto As String, ByRef Protetto As Boolean, CRP_output_is_ignored As Integer) As Boolean
+        Return Gestione_frmTrasTable_SAVE_FIRMWARE_NK(owner, DaLineaDiComando, SerialNumber_DaEsterno, Tras_database, DeviceIsEncrypted, NomeCompletoFileDeviceTarget, NomeCompletoFileBinario, CRP_output_is_ignored, False, NomeFinaleImposto, Protetto, New List(Of String))
+    End Function
+
+    ''' <summary>
+    ''' The programmer's (017) form: silent saves without asking, and errorList collects what
+    ''' went wrong.
+    ''' </summary>
+    Public Function Gestione_frmTrasTable_SAVE_FIRMWARE_NK(owner As Form, DaLineaDiComando As Boolean, SerialNumber_DaEsterno As Integer, Tras_database As DataSet, DeviceIsEncrypted As Boolean, NomeCompletoFileDeviceTarget As String, NomeCompletoFileBinario As String, CRP_output_is_ignored As Integer, silent As Boolean, ByRef NomeFinaleImposto As String, ByRef Protetto As Boolean, ByRef errorList As List(Of String)) As Boolean
 
         Dim filename As String
         Dim pathname As String
@@ -989,7 +997,7 @@ salta:
 
         LastSerialNumberStart = 0
 
-        If Salva_NK(owner, DaLineaDiComando, SerialNumber_DaEsterno, Tras_database, DeviceIsEncrypted, NomeCompletoFileDeviceTarget, convertedfilename, pathname, exten, estensione_nuovo_file, "SAVE_FIRMWARETOFILENK_TITLE", NomeFinaleImposto, Protetto, New List(Of String), False, False, 0, 0, CRP_output_is_ignored) Then Gestione_frmTrasTable_SAVE_FIRMWARE_NK = True
+        If Salva_NK(owner, DaLineaDiComando, SerialNumber_DaEsterno, Tras_database, DeviceIsEncrypted, NomeCompletoFileDeviceTarget, convertedfilename, pathname, exten, estensione_nuovo_file, "SAVE_FIRMWARETOFILENK_TITLE", NomeFinaleImposto, Protetto, errorList, False, False, 0, 0, CRP_output_is_ignored, silent) Then Gestione_frmTrasTable_SAVE_FIRMWARE_NK = True
 
     End Function
 

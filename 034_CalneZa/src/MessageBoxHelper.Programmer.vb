@@ -161,6 +161,16 @@ Partial Public Module MessageModule
             Return SelectPath(grid, path)
         End Function
 
+        ''' <summary>
+        ''' After the selected folder changed: its sub folders are loaded and shown.
+        ''' </summary>
+        Public Shared Sub RefreshDirectoryTree(grid As SuperGridControl)
+            Dim row As GridRow = grid.PrimaryGrid.ActiveRow
+            If row Is Nothing Then Exit Sub
+            LoadSubFolders(row)
+            row.Expanded = True
+        End Sub
+
         Public Shared Sub CollapseAll(grid As SuperGridControl)
             grid.PrimaryGrid.CollapseAll()
         End Sub

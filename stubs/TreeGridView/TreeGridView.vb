@@ -31,6 +31,10 @@ Public Class TreeGridView
         Return TryCast(Rows(index), TreeGridNode)
     End Function
 
+    Public Function GetNodeForRow(row As DataGridViewRow) As TreeGridNode
+        Return TryCast(row, TreeGridNode)
+    End Function
+
     Public Sub CollapseAll()
         For Each n As TreeGridNode In _nodes
             n.Collapse()

@@ -1,4 +1,4 @@
-Imports AppRoot
+Imports PriteVia
 
 Namespace DeviceExport
 Module ExportHelpers

@@ -704,7 +704,7 @@ Module ProgrammingConstants
     ''' </summary>
     Public Function ProgramDevice(ByVal OwnerForm As Form, ByVal ProgramTarget As Boolean, ByVal TargetFile As String, ByVal TargetPath As String, ByVal CheckSumPattern As UInt32, ByVal TargetName As String, ByVal CheckSumOffset As Byte, ByVal CalibrationFile As String, ByVal AuxFile As String, ByVal CalibrationType As Integer, ByVal TargetCF As Integer, ByVal DeviceName As String, ByVal AuxDeviceName As String, ByVal Instructions() As Instruction, ByVal Variables() As KeyValue, ByVal MasterID As Integer, ByVal MasterAddress As String, ByVal DeviceSerial As String, ByRef ResultFlag As Boolean, ByRef StatusFlag As Boolean) As Integer
         Dim Result As Integer = 1
-        Result = ApplicationContext.ConfigLocations.ProgramManager.OmniProgram(OwnerForm, StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ProgramTarget, TargetFile, TargetPath, CheckSumPattern, TargetName, CheckSumOffset, CalibrationFile, AuxFile, CalibrationType, TargetCF, DeviceName, AuxDeviceName, DongleStartup.CommandFlags.ActiveFlags, MasterID, MasterAddress, DeviceSerial, CInt(StartupModule.CrpOutputEnabled), Instructions, Variables, ResultFlag, StatusFlag)
+        Result = ApplicationContext.ConfigLocations.ProgramManager.OmniProgram(OwnerForm, StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ProgramTarget, TargetFile, TargetPath, CheckSumPattern, TargetName, CheckSumOffset, CalibrationFile, AuxFile, CalibrationType, TargetCF, DeviceName, AuxDeviceName, DongleStartup.CommandFlags.CanCode, MasterID, MasterAddress, DeviceSerial, CInt(StartupModule.CrpOutputEnabled), Instructions, Variables, ResultFlag, StatusFlag)
         Return Result
     End Function
 

@@ -114,22 +114,22 @@ Module MainFormController
             CalneZa.FormAndControlModule.TryTopAlignment(frmMDI, MainMenuNotifier.CounterTwo)
             ' After each alignment change, the page from the saved "CurrentPage" setting is
             ' exported again.
-            App.MemoryInterface.MemoryInterfaceStore.ExportPage(SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, ConfigLocations.UserFileName, "MemoryInterface", "CurrentPage", False))
+            App.MemoryInterface.MemoryInterfaceStore.ExportPage(SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "MemoryInterface", "CurrentPage", False))
         End If
         If (MainMenuNotifier.FlagFour = True) Then
             MainMenuNotifier.FlagFour = False
             CalneZa.FormAndControlModule.TryLeftAlignment(frmMDI, MainMenuNotifier.CounterThree)
-            App.MemoryInterface.MemoryInterfaceStore.ExportPage(SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, ConfigLocations.UserFileName, "MemoryInterface", "CurrentPage", False))
+            App.MemoryInterface.MemoryInterfaceStore.ExportPage(SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "MemoryInterface", "CurrentPage", False))
         End If
         If (MainMenuNotifier.FlagFive = True) Then
             MainMenuNotifier.FlagFive = False
             CalneZa.FormAndControlModule.TryHeightAlignment(frmMDI, MainMenuNotifier.CounterFour)
-            App.MemoryInterface.MemoryInterfaceStore.ExportPage(SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, ConfigLocations.UserFileName, "MemoryInterface", "CurrentPage", False))
+            App.MemoryInterface.MemoryInterfaceStore.ExportPage(SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "MemoryInterface", "CurrentPage", False))
         End If
         If (MainMenuNotifier.FlagSix = True) Then
             MainMenuNotifier.FlagSix = False
             CalneZa.FormAndControlModule.TryWidthAlignment(frmMDI, MainMenuNotifier.CounterFive)
-            App.MemoryInterface.MemoryInterfaceStore.ExportPage(SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, ConfigLocations.UserFileName, "MemoryInterface", "CurrentPage", False))
+            App.MemoryInterface.MemoryInterfaceStore.ExportPage(SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "MemoryInterface", "CurrentPage", False))
         End If
 
         ' The polling timer stays off while ResumeCommunication runs, because that call can loop
@@ -718,7 +718,7 @@ Module MainFormController
     Public Sub LoadStartupPage()
         Dim Startup_page As String
 
-        Startup_page = SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, ConfigLocations.UserFileName, "MemoryInterface", "CurrentPage", False)
+        Startup_page = SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "MemoryInterface", "CurrentPage", False)
 
         ' The page falls back to "programmenu" when the setting is empty or the saved page is not
         ' handled.

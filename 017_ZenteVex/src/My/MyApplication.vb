@@ -108,7 +108,7 @@ Namespace My
                                 strParam = s.Substring("-FILE".Length, s.Length - "-FILE".Length)
 
                                 If Not IO.File.Exists(strParam) Then
-                                    MsgBox(My.Application.Info.AssemblyName & " received a request to flash a device using instructions written in a XML file" & vbCrLf & strParam & vbCrLf & "that does not exist", MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Error")
+                                    MsgBox(My.Application.Info.AssemblyName & " received a request to flash a device using instructions written in a XML file" & vbCrLf & strParam & vbCrLf & "that does not exist", MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, "Error")
                                     ' Result files are written before exiting, so a calling tool
                                     ' sees the failure even though no job ran.
                                     Dim ExitCode As Integer = ProgrammingConstants.ProcessingFailed
@@ -132,7 +132,7 @@ Namespace My
                                 StartupModule.ServerAddress = s.Substring("-VARIABLELIST".Length, s.Length - "-VARIABLELIST".Length)
 
                                 If Not IO.File.Exists(StartupModule.ServerAddress) Then
-                                    MsgBox(My.Application.Info.AssemblyName & " was given a dictionary file" & vbCrLf & StartupModule.ServerAddress & vbCrLf & "that does not exist", MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Error")
+                                    MsgBox(My.Application.Info.AssemblyName & " was given a dictionary file" & vbCrLf & StartupModule.ServerAddress & vbCrLf & "that does not exist", MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, "Error")
                                     Dim ExitCode As Integer = ProgrammingConstants.ConfigurationError
                                     PublishResults(strParam, ExitCode)
                                     Environment.Exit(ExitCode)
@@ -183,7 +183,7 @@ Namespace My
                         System.IO.File.Delete(StartupModule.DeviceIdentifier)
                     Catch ex As Exception
                         CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
-                        MsgBox(My.Application.Info.AssemblyName & " failed to handle (1) the temporary file " & vbCrLf & StartupModule.DeviceIdentifier, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Error")
+                        MsgBox(My.Application.Info.AssemblyName & " failed to handle (1) the temporary file " & vbCrLf & StartupModule.DeviceIdentifier, MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, "Error")
                         Dim ExitCode As Integer = ProgrammingConstants.OperationAborted
                         Environment.Exit(ExitCode)
                     End Try
@@ -269,10 +269,10 @@ Namespace My
             Try
                 If Not ECTSCLibrary.Efinet.PublishResultTxt(PublishTargetsCurrDir, PublishTargetsLogDir, MyRes, 0) Then
                     ' errore in scrittura
-                    MsgBox(My.Application.Info.AssemblyName & vbNewLine & "Can't write 'Result.txt'. Check access rights.", MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Error")
+                    MsgBox(My.Application.Info.AssemblyName & vbNewLine & "Can't write 'Result.txt'. Check access rights.", MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, "Error")
                 End If
             Catch ex As Exception
-                MsgBox(My.Application.Info.AssemblyName & vbNewLine & "Can't write 'Result.txt'. Check access rights.", MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Error")
+                MsgBox(My.Application.Info.AssemblyName & vbNewLine & "Can't write 'Result.txt'. Check access rights.", MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, "Error")
             End Try
 
             Try
@@ -280,10 +280,10 @@ Namespace My
                 If Not ECTSCLibrary.Efinet.PublishDataTxt(MessageToOutput, DataTable, PublishTargetsCurrDir,
                                                           PublishTargetsLogDir, 0) Then
                     ' errore in publish
-                    MsgBox(My.Application.Info.AssemblyName & vbNewLine & "Can't write 'Data.txt'. Check access rights.", MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Error")
+                    MsgBox(My.Application.Info.AssemblyName & vbNewLine & "Can't write 'Data.txt'. Check access rights.", MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, "Error")
                 End If
             Catch ex As Exception
-                MsgBox(My.Application.Info.AssemblyName & vbNewLine & "Can't write 'Data.txt'. Check access rights.", MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Error")
+                MsgBox(My.Application.Info.AssemblyName & vbNewLine & "Can't write 'Data.txt'. Check access rights.", MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, "Error")
             End Try
             ' File.Exists returns False for Nothing or an empty path, so nothing is deleted when
             ' no temporary copy was made.
@@ -291,7 +291,7 @@ Namespace My
                 Try
                     System.IO.File.Delete(StartupModule.DeviceIdentifier)
                 Catch ex As Exception
-                    MsgBox(My.Application.Info.AssemblyName & " failed to handle (2) the temporary file " & vbCrLf & StartupModule.DeviceIdentifier, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Error")
+                    MsgBox(My.Application.Info.AssemblyName & " failed to handle (2) the temporary file " & vbCrLf & StartupModule.DeviceIdentifier, MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, "Error")
                 End Try
             End If
 

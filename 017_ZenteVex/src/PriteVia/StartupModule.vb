@@ -29,7 +29,7 @@ Module StartupModule
     ''' <summary>
     ''' Passed with every settings read and write in this module.
     ''' </summary>
-    Public DeviceAlterMode As DorroLio.EvmeLor.AlterDeviceEnum = DorroLio.EvmeLor.AlterDeviceEnum.None
+    Public DeviceAlterMode As DorroLio.EvmeLor.AlterDeviceEnum = DorroLio.EvmeLor.AlterDeviceEnum.CanAlterDevice
     Public DeviceScanner As TalvaLor.ECTScanForDevice
     Public RemoteDeviceManagementStarter As RemoteDeviceManagementStartStop.RemoteDeviceManagementStartStopClass
     Public RemoteDeviceManager As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface
@@ -111,7 +111,7 @@ Module StartupModule
         Dim deviceAvailableAndEnabled As Boolean
         'KeyField
         If SharedData.Carica_Settaggi(RemoteDeviceManager, DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "CDFX", "KeyField", False) = "" Then
-            KeyField = TalvaLor.Calibration.KeyFieldEnum.IdentificationNumberBaseSerialNumber
+            KeyField = TalvaLor.Calibration.KeyFieldEnum.FactoryName
             With SharedData
                 .Salva_Settaggi(RemoteDeviceManager, DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "CDFX", "KeyField", CStr(KeyField), False, False)
             End With
@@ -123,7 +123,7 @@ Module StartupModule
             ' IdentificationNumberBaseSerialNumber and saved back. A non-numeric stored value
             ' makes the CInt above throw before this check is reached.
             If KeyField < 0 Or KeyField > 2 Then
-                KeyField = TalvaLor.Calibration.KeyFieldEnum.IdentificationNumberBaseSerialNumber
+                KeyField = TalvaLor.Calibration.KeyFieldEnum.FactoryName
                 With SharedData
                     .Salva_Settaggi(RemoteDeviceManager, DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "CDFX", "KeyField", CStr(KeyField), False, False)
                 End With
@@ -469,7 +469,7 @@ Module StartupModule
         If Len(ApplicationContext.ConfigLocations.UserFileName) > Len(".USR") Then
             If UCase(ApplicationContext.ConfigLocations.UserFileName).EndsWith(".USR") Then
                 'tolgo l'ext .USR
-                ApplicationContext.ConfigLocations.UserFileName = Left(ApplicationContext.ConfigLocations.UserFileName, Len(ApplicationContext.ConfigLocations.UserFileName) - Len(".USR"))
+                ApplicationContext.ConfigLocations.UserFileName = Strings.Left(ApplicationContext.ConfigLocations.UserFileName, Len(ApplicationContext.ConfigLocations.UserFileName) - Len(".USR"))
             End If
         End If
     End Sub

@@ -577,7 +577,7 @@ Partial Public Class frmCRPManager
             Dim ListStringExt As New List(Of String)()
 
             For i As Integer = 0 To frd.Length - 1
-                directoryname = "." & CStr(frd.Item(i)("ID"))
+                directoryname = "." & CStr(frd(i)("ID"))
                 If Not (ListStringExt.Contains(directoryname)) Then
                     If Directory.Exists(index) Then
                         ' A "*.ext" pattern with a three-letter extension also matches longer
@@ -1292,7 +1292,7 @@ Partial Public Class frmCRPManager
         LoadChangeBin(index)
         Call gestione_bottoni()
 
-        CalneZa.MessageModule.MessageBoxHelper.actionActivationCellSuperGrid(TreeDirectoryControl)
+        CalneZa.MessageModule.MessageBoxHelper.RefreshDirectoryTree(TreeDirectoryControl)
         TreeDirectoryControl.Enabled = True
         Try
 

@@ -278,7 +278,7 @@ Public Class frmMemoryDownload
                     NomeDiDefault = CStr(tb.Rows(indice)("Type"))
                     Indirizzo_assoluto = New AddressS 'inizializzo senza size
                     Dim OutErrorMessage As Integer
-                    Dim IndirizzoOk As Boolean = StartupModule.ServerNodes(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(MainFormController._isDeviceMode, DeviceKey, False, True)
+                    Dim IndirizzoOk As Boolean = StartupModule.ServerNodes(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(MainFormController._isDeviceMode, DeviceKey, False, True).IsOK
                     Indirizzo_assoluto = StartupModule.ServerNodes(0).ECTCommObj.IndirizzoSToAssoluto(MainFormController._isDeviceMode, _
                                                                                        DeviceKey, _
                                                                                        "", "", _
@@ -333,9 +333,9 @@ Public Class frmMemoryDownload
         ' current state.
         CommandFlags.RefreshFlagEmulation(True)
 
-        ' Outside emulation no download happens here: a warning is shown, and only when an
-        ' interface is connected or the device is on Ethernet.
-        If Not CommandFlags.FlagEmulationIsActivated Then
+        ' While the ECU runs in emulation no download happens here: a warning is shown, and only
+        ' when an interface is connected or the device is on Ethernet.
+        If CommandFlags.FlagEmulationIsActivated Then
             If StartupModule.ServerNodes(0).ECTCommObj.SCO_InterfacciaCollegata() Or MainFormController.IsEthernetDevice(StartupModule.CurrentDeviceId) Then
                 DeviceGridHelper.ShowAuthorizationFailureMessage(DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, {"Memory download"})
             End If

@@ -24,7 +24,7 @@ Partial Public Class frmReceive
                 ' Validation runs afterwards in every case.
                 If IO.Directory.Exists(indirizzo.Text) = True Then
                     If CalneZa.MessageModule.MessageBoxHelper.There_is_crea_cartella(TreeDirectoryControl, indirizzo.Text) = True Then
-                        Apri_Cartella(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl))
+                        NavigateToPath(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl))
                     End If
                 End If
                 Validazione_indirizzo()

@@ -437,7 +437,7 @@ Partial Public Class frmReceive
             Validazione_indirizzo()
             Gestione_frmReceive_aggiorna_settaggi()
             Gestione_frmReceive_aggiorna_lista_descrittori()
-            CalneZa.MessageModule.MessageBoxHelper.InitializeDirectoryTree(TreeDirectoryControl)
+            CalneZa.MessageModule.MessageBoxHelper.RefreshDirectoryTree(TreeDirectoryControl)
             TreeDirectoryControl.Enabled = True
             Try
                 TreeDirectoryControl.Focus()

@@ -120,7 +120,7 @@ Partial Public Class frmTrasTable
             Dim TempBinFile As String = Path.Combine(Path.GetTempPath(), path2:=Path.GetRandomFileName)
             Dim NewCalibrationThread As Calibration = New Calibration _
                 (StartupModule.DefaultLanguageId, StartupModule.ServerNodes(0).ECTCommObj, StartupModule.IsUpdateAvailable, StartupModule.SharedData, _
-                 StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName)
+                 StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.DevicesRootPath)
             NewCalibrationThread.Requested_Calibration_Type_assignment = TabelType
             NewCalibrationThread.BasicCalibrationInfo.Devicename = StartupModule.CurrentDeviceId
             NewCalibrationThread.BasicCalibrationInfo.TabelType = 0

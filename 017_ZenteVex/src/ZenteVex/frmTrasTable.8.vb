@@ -157,7 +157,7 @@ Partial Public Class frmTrasTable
 
                         ' The calibration always uses the first entry of DeviceCommList.
                         MyCalibration = New TalvaLor.Calibration(PriteVia.StartupModule.DefaultLanguageId, PriteVia.StartupModule.ServerNodes(0).ECTCommObj, PriteVia.StartupModule.IsUpdateAvailable, PriteVia.StartupModule.SharedData, PriteVia.StartupModule.RemoteDeviceManager, PriteVia.StartupModule.DeviceAlterMode,
-                            ApplicationContext.ConfigLocations.UserFileName)
+                            ApplicationContext.ConfigLocations.DevicesRootPath)
 
                         MyCalibration.Requested_Calibration_Type_assignment = TypeOfCalibration
 

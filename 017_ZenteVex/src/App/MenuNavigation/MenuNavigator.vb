@@ -133,7 +133,7 @@ Module MenuNavigator
                 If StartupModule.MemoryAreasReadingEnabled <> 0 Then
                     ' With no memory areas defined, message 99 is shown and False is returned
                     ' without closing the current page.
-                    If MemoryAreaHelper.CountMemoryAreas() = 0 Then
+                    If DeviceExport.ExportHelpers.CountUploadedDevices() = 0 Then
                         CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppContext.MainFormContainer.frmMDI,
                                                     DialogTexts.AppMenuFile,
                                                     DialogTexts.CommonMenuFile,
