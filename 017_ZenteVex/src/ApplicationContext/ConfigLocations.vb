@@ -22,7 +22,8 @@ Namespace ApplicationContext
 
         ''' <summary>
         ''' Reads the profile from the registry ("UserName", "DEFAULT" when missing) and strips its
-        ''' ".USR". False when the profile has no folder under USER.
+        ''' ".USR"; a profile without its folder under USER gives way to DEFAULT, whose folder is made
+        ''' when missing. False when it can't be made.
         ''' </summary>
         Public Function CheckStartupConditions() As Boolean
             Try
@@ -30,12 +31,16 @@ Namespace ApplicationContext
             Catch
                 UserFileName = "DEFAULT"
             End Try
-            If UserFileName = "" Then UserFileName = "DEFAULT"
             StartupModule.StripUsrExtension()
-            Dim folder As String = CalneZa.EvneZa.Directory_Base_ECT() & "\USER\" & UserFileName & ".USR"
-            If Not System.IO.Directory.Exists(folder) Then
-                MsgBox("Can't find the user profile" & vbCrLf & folder, MsgBoxStyle.Critical, "Error")
-                Return False
+            Dim users As String = CalneZa.EvneZa.Directory_Base_ECT() & "\USER\"
+            If UserFileName = "" OrElse Not System.IO.Directory.Exists(users & UserFileName & ".USR") Then
+                UserFileName = "DEFAULT"
+                Try
+                    System.IO.Directory.CreateDirectory(users & UserFileName & ".USR")
+                Catch ex As Exception
+                    MsgBox("Can't find the user profile" & vbCrLf & users & UserFileName & ".USR", MsgBoxStyle.Critical, "Error")
+                    Return False
+                End Try
             End If
             Return True
         End Function
