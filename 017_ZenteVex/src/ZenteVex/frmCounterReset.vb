@@ -102,7 +102,8 @@ Public Class frmCounterReset
 
     ''' <summary>
     ''' Writes zero into each counter of the device's TabCounterReset; True when every counter
-    ''' reads back zero. The user confirms first.
+    ''' reads back zero. The user confirms first; the counters that did not read back zero are
+    ''' listed (message 97, as the diagnostic reset lists its items).
     ''' </summary>
     Public Function ResetCounters(ByVal DeviceFileFullPath As String) As Boolean
         If CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.YesNo, 96, Nothing) <> MsgBoxResult.Yes Then
@@ -113,7 +114,7 @@ Public Class frmCounterReset
         Dim presaInCarico As Boolean
         Dim readFromDevice As Boolean
         Dim DeviceName As String = ""
-        Dim allZero As Boolean = True
+        Dim failed As New List(Of String)
         Dim comm As TalvaLor.SyneBex = PriteVia.StartupModule.ServerNodes(0).ECTCommObj
 
         If Not PriteVia.StartupModule.SharedData.MyReadXML_device_MACRO(AppForms.AppContext.MainFormContainer.frmMDI, PriteVia.StartupModule.RemoteDeviceManager, PriteVia.StartupModule.DeviceAlterMode, ds, DeviceFileFullPath, presaInCarico, 0, False, False, 0, 0, True, readFromDevice, False, False) Then
@@ -126,28 +127,28 @@ Public Class frmCounterReset
                 Return False
             End If
             If Not ds.Tables.Contains("TabCounterReset") Then Return False
-            For Each counter As DataRow In ds.Tables("TabCounterReset").Rows
+            For index As Integer = 0 To ds.Tables("TabCounterReset").Rows.Count - 1
+                Dim counter As DataRow = ds.Tables("TabCounterReset").Rows(index)
                 Dim addressResult As Integer
                 Dim address As CalneZa.AddressS = comm.IndirizzoSToAssoluto(JalriRia.MainFormController._isDeviceMode, DeviceName, "", "", counter, "XA_Address", addressResult)
                 Dim size As Integer = CInt(Val(CStr(counter("Size"))))
                 If Not address.IsOK OrElse size <= 0 Then
-                    allZero = False
+                    failed.Add(CStr(index))
                     Continue For
                 End If
                 comm.WriteCAN_numero_versioni(DeviceName, address.ReadOnlyAddressValue, 0, size, comm.DevIDVAR(DeviceName).LSBMSB)
                 Dim readBack(-1) As Byte
                 Dim readError As Boolean
-                If comm.SCO_ReadCAN_versioni(JalriRia.MainFormController._isDeviceMode, DeviceName, address.ReadOnlyAddressValue, size, readBack, readError) <> size Then
-                    allZero = False
-                Else
-                    For b As Integer = 1 To size
-                        If readBack(b) <> 0 Then allZero = False
-                    Next
+                If comm.SCO_ReadCAN_versioni(JalriRia.MainFormController._isDeviceMode, DeviceName, address.ReadOnlyAddressValue, size, readBack, readError) <> size OrElse
+                   readBack.Skip(1).Take(size).Any(Function(b) b <> 0) Then
+                    failed.Add(CStr(index))
                 End If
             Next
         End Using
-        CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.OkOnly, If(allZero, 97S, 98S), Nothing)
-        Return allZero
+        If failed.Count > 0 Then
+            CalneZa.MessageModule.MessageBoxHelper.ShowMessage(AppForms.AppContext.MainFormContainer.frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 97, String.Join(",", failed))
+        End If
+        Return failed.Count = 0
     End Function
 
     Private Sub MyTimer_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyTimer.Tick
