@@ -35,6 +35,17 @@ Public Class TreeGridView
         Return TryCast(row, TreeGridNode)
     End Function
 
+    ' -1 when no row is shown (Mono's DataGridView gives 0 then).
+    Public Shadows Property FirstDisplayedScrollingRowIndex As Integer
+        Get
+            If Rows.GetRowCount(DataGridViewElementStates.Visible) = 0 Then Return -1
+            Return MyBase.FirstDisplayedScrollingRowIndex
+        End Get
+        Set(value As Integer)
+            MyBase.FirstDisplayedScrollingRowIndex = value
+        End Set
+    End Property
+
     Public Sub CollapseAll()
         For Each n As TreeGridNode In _nodes
             n.Collapse()

@@ -51,8 +51,11 @@ Namespace ZenteVex
             CreateHandle(cp)
         End Sub
 
+        ''' <summary>
+        ''' Lets the window go (Mono can't destroy a window that belongs to no control).
+        ''' </summary>
         Public Sub Dispose() Implements IDisposable.Dispose
-            DestroyHandle()
+            ReleaseHandle()
         End Sub
     End Class
 End Namespace
