@@ -549,7 +549,8 @@ Module ProgrammingConstants
 
         SendDebugMessage(5, "Mem gp0")
 
-        Dim err As Integer = 0
+        ' A production file counts only when it was written: both saves below clear the failure.
+        Dim err As Integer = GenericFailure
         Dim calseed As String = ""
         Dim CalibrationCreated As Boolean = False
 
@@ -658,7 +659,9 @@ Module ProgrammingConstants
                         Dim FirmwareFlag As Boolean
                         Dim NewOtherList As New List(Of String)
 
-                        ApplicationContext.ConfigLocations.ProgramManager.Gestione_frmTrasTable_SAVE_FIRMWARE_NK(AppForms.AppContext.MainFormContainer.frmMDI, False, 0, Data_Table_DB, IsEncrypted, Requested_Device_Name, Target_RecFile, CInt(StartupModule.CrpOutputEnabled), True, Requested_Output_File, FirmwareFlag, NewOtherList)
+                        If ApplicationContext.ConfigLocations.ProgramManager.Gestione_frmTrasTable_SAVE_FIRMWARE_NK(AppForms.AppContext.MainFormContainer.frmMDI, False, 0, Data_Table_DB, IsEncrypted, Requested_Device_Name, Target_RecFile, CInt(StartupModule.CrpOutputEnabled), True, Requested_Output_File, FirmwareFlag, NewOtherList) Then
+                            err = 0
+                        End If
                     End If
 
                     Data_Table_DB.Dispose()

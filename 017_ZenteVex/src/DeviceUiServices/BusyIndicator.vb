@@ -58,10 +58,10 @@ Namespace DeviceUiServices
         End Sub
 
         ''' <summary>
-        ''' The user's options for the pages, kept in the profile: which commands are enabled.
+        ''' What the user may do on the pages: the commands the permission key or the dongle allow.
         ''' </summary>
         Public Sub CaricaParametriUtente()
-            DongleStartup.CommandFlags.LoadFromProfile()
+            DongleStartup.CommandFlags.CheckDongle(True)
         End Sub
 
     End Module

@@ -2,29 +2,30 @@ Imports PriteVia
 
 Namespace DongleStartup
     ''' <summary>
-    ''' Which commands the pages enable, read from the user's profile (section "Commands", each
-    ''' flag by its name, "1" when missing), the state of the page in use, and the production
-    ''' dongle's state, asked of bingen.dll.
+    ''' Which commands the pages may run: sending and receiving calibrations and firmware need the
+    ''' interface's permission key or the production dongle with its keys (both asked of
+    ''' bingen.dll; this machine has neither, so they stay refused); the state of the page in use.
     ''' </summary>
     Module CommandFlags
 
         Private Declare Function dongleIsConnected Lib "bingen.dll" () As Short
         Private Declare Function dongleContainKeys Lib "bingen.dll" () As Short
+        Private Declare Function isGoodInterface Lib "bingen.dll" () As Short
 
-        Public CanSendCalibration As Boolean = True
-        Public CanSendFirmware As Boolean = True
-        Public FirmwareEnabled As Boolean = True
-        Public TableEnabled As Boolean = True
-        Public TableCmdAllowed As Boolean = True
-        Public TablePcAllowed As Boolean = True
-        Public TableFwAllowed As Boolean = True
-        Public TableBinAllowed As Boolean = True
-        Public EnableReceiveMainCalib As Boolean = True
-        Public EnableReceiveSetupCalib As Boolean = True
-        Public EnableReceiveLearnCalib As Boolean = True
-        Public ReceiveMD_active As Boolean = True
-        Public ReceiveDS_active As Boolean = True
-        Public ReceiveLD_active As Boolean = True
+        Public CanSendCalibration As Boolean
+        Public CanSendFirmware As Boolean
+        Public FirmwareEnabled As Boolean
+        Public TableEnabled As Boolean
+        Public TableCmdAllowed As Boolean
+        Public TablePcAllowed As Boolean
+        Public TableFwAllowed As Boolean
+        Public TableBinAllowed As Boolean
+        Public EnableReceiveMainCalib As Boolean
+        Public EnableReceiveSetupCalib As Boolean
+        Public EnableReceiveLearnCalib As Boolean
+        Public ReceiveMD_active As Boolean
+        Public ReceiveDS_active As Boolean
+        Public ReceiveLD_active As Boolean
         Public FlagEmulationIsActivated As Boolean
 
         ''' <summary>Interface codes the server reports (CAN interface, connected device).</summary>
@@ -40,45 +41,32 @@ Namespace DongleStartup
         Public UpdatesStopped As Boolean
         Public MenuHidden As Boolean
 
-        Public Sub LoadFromProfile()
-            CanSendCalibration = ReadFlag("CanSendCalibration")
-            CanSendFirmware = ReadFlag("CanSendFirmware")
-            FirmwareEnabled = ReadFlag("FirmwareEnabled")
-            TableEnabled = ReadFlag("TableEnabled")
-            TableCmdAllowed = ReadFlag("TableCmdAllowed")
-            TablePcAllowed = ReadFlag("TablePcAllowed")
-            TableFwAllowed = ReadFlag("TableFwAllowed")
-            TableBinAllowed = ReadFlag("TableBinAllowed")
-            EnableReceiveMainCalib = ReadFlag("EnableReceiveMainCalib")
-            EnableReceiveSetupCalib = ReadFlag("EnableReceiveSetupCalib")
-            EnableReceiveLearnCalib = ReadFlag("EnableReceiveLearnCalib")
-            ReceiveMD_active = ReadFlag("ReceiveMD_active")
-            ReceiveDS_active = ReadFlag("ReceiveDS_active")
-            ReceiveLD_active = ReadFlag("ReceiveLD_active")
-        End Sub
-
-        Private Function ReadFlag(ByVal name As String) As Boolean
-            Dim value As String = StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "Commands", name, False)
-            Return value = "" OrElse Val(value) <> 0
-        End Function
-
         ''' <summary>
-        ''' Asks bingen.dll for the production dongle and its keys: DongleValid only when both are
-        ''' there. Without the library the dongle counts as absent.
+        ''' Asks bingen.dll for the production dongle and its keys (DongleValid only when both are
+        ''' there) and for the interface's permission key; the commands are allowed when one of
+        ''' them grants. Without the library both count as absent.
         ''' </summary>
         Public Sub CheckDongle(ByVal force As Boolean)
             If Not force AndAlso DongleStatus <> -1 Then Exit Sub
             DongleValid = False
             DongleStatus = 0
-            If Not StartupModule.IsDongleLibraryValid Then Exit Sub
-            Try
-                If dongleIsConnected() = 1 AndAlso dongleContainKeys() = 1 Then
-                    DongleStatus = 1
-                    DongleValid = True
-                End If
-            Catch ex As Exception
-                CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
-            End Try
+            Dim granted As Boolean = False
+            If StartupModule.IsDongleLibraryValid Then
+                Try
+                    If dongleIsConnected() = 1 AndAlso dongleContainKeys() = 1 Then
+                        DongleStatus = 1
+                        DongleValid = True
+                    End If
+                    granted = DongleValid OrElse isGoodInterface() = 1
+                Catch ex As Exception
+                    CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
+                End Try
+            End If
+            CanSendCalibration = granted : CanSendFirmware = granted : FirmwareEnabled = granted
+            TableEnabled = granted : TableCmdAllowed = granted : TablePcAllowed = granted
+            TableFwAllowed = granted : TableBinAllowed = granted
+            EnableReceiveMainCalib = granted : EnableReceiveSetupCalib = granted : EnableReceiveLearnCalib = granted
+            ReceiveMD_active = granted : ReceiveDS_active = granted : ReceiveLD_active = granted
         End Sub
 
         ''' <summary>

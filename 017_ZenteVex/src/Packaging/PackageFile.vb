@@ -459,7 +459,7 @@ L3:
         Dim strBaseFull As String = Path.GetFullPath(Replace(strBase & "\", "\\", "\"))
         ' The trailing separator stops a sibling folder such as Temp2 from matching a base of
         ' Temp.
-        If Not strBaseFull.EndsWith("\") Then strBaseFull = strBaseFull & "\"
+        If Not strBaseFull.EndsWith(Path.DirectorySeparatorChar) Then strBaseFull = strBaseFull & Path.DirectorySeparatorChar
         Dim strPathFull As String = Path.GetFullPath(strPath)
         ' The base itself does not count as inside, and the comparison ignores case as Windows
         ' paths do.
