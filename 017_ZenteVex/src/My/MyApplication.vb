@@ -95,6 +95,11 @@ Namespace My
                     Case "/EXPLAIN", "-EXPLAIN"
                         StartupModule.DebugMode = True
                     Case Else
+                        ' /LINE<n>: the communication line the main menu chose (a bare /LINE names
+                        ' none, and 0 stays).
+                        If UCase(Trim(s)).StartsWith("/LINE") Or UCase(Trim(s)).StartsWith("-LINE") Then
+                            StartupModule.PortNumber = CInt(Val(Trim(s).Substring("/LINE".Length)))
+                        End If
                         'find a file declaration
                         If UCase(Trim(s)).StartsWith("/FILE") Or UCase(Trim(s)).StartsWith("-FILE") Then
                             s = UCase(Trim(s))
