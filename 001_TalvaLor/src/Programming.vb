@@ -31,7 +31,7 @@ Partial Public Class Programming
 
     Private ReadOnly OffBitRate As Byte
     Private ReadOnly OnBitRate As Byte
-    Private StaticTableMode As Boolean
+    Private StaticTableMode As Boolean = True
     ''' <summary>
     ''' These are indexes into MSG_Array. The same numbers serve as the codes stored in
     ''' StatoCorrente_Code.

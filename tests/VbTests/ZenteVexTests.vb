@@ -30,7 +30,7 @@ Public Class ZenteVexTests
     End Property
 
     ' A device that the production file can be made for: its line, its programmer header and the
-    ' flash area its BIN files go to (ToDeviceVia 2).
+    ' flash area its BIN files go to (ToDeviceVia 2); and a setup map in its memory.
     Private Sub WriteDevice()
         Dim ds As New DataSet("ZVX")
         ds.Tables.Add("CAN_Id").Columns.AddRange({New DataColumn("ToEcu_App_CAN_Id"), New DataColumn("App_CAN_Id"), New DataColumn("ToEcu_Kernel_CAN_Id"), New DataColumn("Kernel_CAN_Id")})
@@ -47,7 +47,10 @@ Public Class ZenteVexTests
         ds.Tables.Add("MemoryMap").Columns.AddRange({New DataColumn("ID"), New DataColumn("ToDeviceVia", GetType(Integer)), New DataColumn("CalibrationType", GetType(Integer)),
                                                       New DataColumn("Counter", GetType(Integer)), New DataColumn("FlashCodeStart", GetType(Integer)), New DataColumn("FlashCodeSize", GetType(Integer)),
                                                       New DataColumn("LearnEnable", GetType(Boolean)), New DataColumn("XA_EnableAddress")})
-        ds.Tables("MemoryMap").Rows.Add("BIN", 2, 0, 1, &H8000, 4096, False, "")
+        ds.Tables("MemoryMap").Columns.AddRange({New DataColumn("XA_AMMStartAddress"), New DataColumn("XA_AMMStopAddress"), New DataColumn("XAV_SizeValue"), New DataColumn("Editable", GetType(Boolean))})
+        ds.Tables("MemoryMap").Rows.Add("BIN", 2, 0, 1, &H8000, 4096, False, "", "", "", "", False)
+        ' Its setup map (ECF): 256 bytes at 0x9000 of the ECU's memory, written directly.
+        ds.Tables("MemoryMap").Rows.Add("ECF", 0, 3, 2, 0, 0, False, "", "0x9000", "", "e(256)", False)
         Directory.CreateDirectory(Path.Combine(start.DataDir, "DEVICE", "ZVX.DEV"))
         ds.WriteXml(Path.Combine(start.DataDir, "DEVICE", "ZVX.DEV", "ZVX.XML"), XmlWriteMode.WriteSchema)
     End Sub
@@ -99,10 +102,33 @@ Public Class ZenteVexTests
         Dim text As String = System.Text.Encoding.ASCII.GetString(hdr)
         Assert.StartsWith("HDR1", text)
         Assert.Contains("FlashCodeSize=4096", text)
-        ' The plain file: no dongle or interface key encrypted it.
+        ' One production file, for serial 0 (none asked).
         Assert.Contains("SerialNumberStart=0", text)
         Assert.Equal(CByte(999 And 255), hdr(hdr.Length - 4096 + 999))
         Assert.Equal(CByte(&HFF), hdr(hdr.Length - 1))
+    End Sub
+
+    ''' <summary>
+    ''' A setup map sent to the ECU by a batch job is in the ECU's memory, byte for byte.
+    ''' </summary>
+    <Fact>
+    Public Sub BatchSendsAMapThatReadsBackFromTheEcu()
+        WriteDevice()
+        Dim map() As Byte = Guid.NewGuid().ToByteArray().Concat(Enumerable.Range(0, 240).Select(Function(i) CByte(i))).ToArray()
+        File.WriteAllBytes(Path.Combine(start.DataDir, "CAL.BIN"), map)
+        WriteJob("JOB5.XML", {"setTargetDeviceName", "DEVICE/ZVX.DEV/ZVX.XML"}, {"setCalibrationFile", "CAL.BIN,1"}, {"setCalibrationType", "3"})
+        ' The ECU answers with its static table (at 0x1000), as the programmer checks first.
+        Dim client As New TalvaLor.SyneBex("127.0.0.1", False)
+        Assert.True(client.SCO_InitComunicazione("tests"))
+        client.SCO_WriteCAN_ArrayBytes_Versioni(TalvaLor.SyneBex.VirtualDeviceName_InterfacciaParallela, 0UL, {0, 0, &H10, 0}, 0, 4)
+        Dim result As String = "", data As String = ""
+        Assert.Equal(0, RunBatch("JOB5.XML", result, data))
+        Assert.StartsWith("Success", result)
+
+        Dim read() As Byte = Nothing
+        Assert.Equal(CShort(256), client.SCO_ReadCAN_ArrayBytes_Versioni(True, TalvaLor.SyneBex.VirtualDeviceName_InterfacciaParallela, &H9000UL, read, 256))
+        client.SCO_ChiudiServerComunicazione()
+        Assert.Equal(map, read.Skip(1).ToArray())
     End Sub
 
     ''' <summary>
@@ -123,6 +149,20 @@ Public Class ZenteVexTests
         Assert.StartsWith("Error: 10010 Missing file names.", data)
         File.WriteAllText(Path.Combine(start.DataDir, "JOB4.XML"), "<Job><Other/></Job>")
         Assert.Equal(10002 And 255, RunBatch("JOB4.XML", result, data))
+    End Sub
+
+    ''' <summary>
+    ''' Without the production dongle or the interface's permission key (bingen.dll answers for
+    ''' both), the pages may neither send nor receive maps and firmware.
+    ''' </summary>
+    <Fact>
+    Public Sub CommandsAreRefusedWithoutTheDongle()
+        PriteVia.StartupModule.IsDongleLibraryValid = CalneZa.FileModule.FunctionExists_in_DLL("bingen.dll", "dongleIsConnected") And CalneZa.FileModule.FunctionExists_in_DLL("bingen.dll", "dongleContainKeys")
+        Assert.True(PriteVia.StartupModule.IsDongleLibraryValid)
+        DongleStartup.CommandFlags.CheckDongle(True)
+        Assert.Equal(CShort(0), DongleStartup.CommandFlags.DongleStatus)
+        Assert.False(DongleStartup.CommandFlags.DongleValid)
+        Assert.False(DongleStartup.CommandFlags.CanSendCalibration Or DongleStartup.CommandFlags.CanSendFirmware Or DongleStartup.CommandFlags.TableCmdAllowed Or DongleStartup.CommandFlags.EnableReceiveMainCalib)
     End Sub
 
     ''' <summary>
