@@ -276,11 +276,11 @@ Module StartupModule
                 If ResetDiagEnabled <> 0 And ResetDiagEnabled <> 1 Then
                     ResetDiagEnabled = 0
                     ' Memorizza valore per Resetdiag/Enabled
-                    .Salva_Settaggi(RemoteDeviceManager, DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "Resetdiag", "Enabled", CStr(ResetDiagEnabled), False, False)
+                    .Salva_Settaggi(RemoteDeviceManager, DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "ResetDiag", "Enabled", CStr(ResetDiagEnabled), False, False)
                 End If
             Else
                 ResetDiagEnabled = 0
-                .Salva_Settaggi(RemoteDeviceManager, DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "Resetdiag", "Enabled", CStr(ResetDiagEnabled), False, False)
+                .Salva_Settaggi(RemoteDeviceManager, DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "ResetDiag", "Enabled", CStr(ResetDiagEnabled), False, False)
             End If
         End With
         ' Carica valore per OutputDiagnosis/Enabled
