@@ -2,8 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.IO;
-using bravelia.ASAP2.Interfaces;
 using bravelia.Helpers;
+using bravelia.ASAP2.Helpers;
 
 namespace bravelia.MDF.V3
 {
@@ -57,7 +57,7 @@ namespace bravelia.MDF.V3
                 // to it.
                 references[next] = cnblock;
                 CNBlocks.Add(cnblock);
-                next = cnblock.Xlx6FCgKsxb;
+                next = cnblock._nextBlockLink;
             }
             // Channels are ordered by their byte position in the record, additional offset plus
             // bit offset in whole bytes; a channel at bit 20 with no additional offset sorts as
@@ -76,7 +76,7 @@ namespace bravelia.MDF.V3
                 br.BaseStream.Position = next;
                 SRBLOCK srblock = new(br);
                 SRBlocks.Add(srblock);
-                next = srblock.oyF6dloRbmF;
+                next = srblock._nextBlockLink;
             }
         }
 

@@ -3,10 +3,10 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.IO;
 using bravelia.ASAP2;
-using bravelia.ASAP2.Interfaces;
 using bravelia.Helpers;
+using bravelia.ASAP2.Helpers;
 using bravelia.MDF.V3;
-using bravelia.MDF.V3.Util;
+using bravelia.MDF.V4;
 
 namespace bravelia.MDF.V3
 {
@@ -72,14 +72,14 @@ namespace bravelia.MDF.V3
         /// Builds a data group holding one channel group taken from a split; the group is moved
         /// here and its DGBlock reassigned, and the comment names its record id.
         /// </summary>
-        private DGBLOCK(IDGBLOCK src, g63lHZ6uSfNIPwsPLj3C.OhLjq46uV9qB833CdW0C expander)
+        private DGBLOCK(IDGBLOCK src, DGExpander expander)
             : base("DG", 28)
         {
             this.recordIDType = src.RecordIDType;
             this.expander = expander;
-            this.CGBlocks.Add(expander.ijk6ua2SPhP);
-            ((CGBLOCK)expander.ijk6ua2SPhP).DGBlock = this;
-            this.comment = string.Format(bravelia.ASAP2.Properties.Resources.strMDFResortMsg, expander.ijk6ua2SPhP.RecordID);
+            this.CGBlocks.Add(expander.cgBlock);
+            ((CGBLOCK)expander.cgBlock).DGBlock = this;
+            this.comment = string.Format(bravelia.ASAP2.Properties.Resources.strMDFResortMsg, expander.cgBlock.RecordID);
         }
 
         #endregion
@@ -91,7 +91,7 @@ namespace bravelia.MDF.V3
         private uint firstCGBlockLink;
         internal uint nextDGBlockLink;
         private readonly BinaryReader reader;
-        private readonly g63lHZ6uSfNIPwsPLj3C.OhLjq46uV9qB833CdW0C expander;
+        private readonly DGExpander expander;
         private readonly string comment = string.Empty;
 
         /// <summary>
@@ -223,7 +223,7 @@ namespace bravelia.MDF.V3
             }
             else
             {
-                br = expander.z1w6uMG8pPM().Rd76uY4Sx0u();
+                br = expander.getReader().getReader();
                 br.BaseStream.Position = offset;
             }
             br.Read(buffer, 0, buffer.Length);
@@ -248,12 +248,12 @@ namespace bravelia.MDF.V3
                 return dgBlocks;
             }
 
-            Dictionary<UInt64, g63lHZ6uSfNIPwsPLj3C.OhLjq46uV9qB833CdW0C> expanders = new Dictionary<UInt64, g63lHZ6uSfNIPwsPLj3C.OhLjq46uV9qB833CdW0C>();
+            Dictionary<UInt64, DGExpander> expanders = new Dictionary<UInt64, DGExpander>();
             try
             {
                 foreach (ICGBLOCK cgBlock in CGBlocks)
                 {
-                    expanders[cgBlock.RecordID] = new g63lHZ6uSfNIPwsPLj3C.OhLjq46uV9qB833CdW0C(cgBlock);
+                    expanders[cgBlock.RecordID] = new DGExpander(cgBlock);
                     // Record counts are reset so they can be counted again while records are
                     // handed to each group.
                     cgBlock.RecordCount = 0;
@@ -282,7 +282,7 @@ namespace bravelia.MDF.V3
                     }
                     // An unknown record id ends the scan, since the record length to skip cannot
                     // be known.
-                    if (!expanders.TryGetValue(recordID, out g63lHZ6uSfNIPwsPLj3C.OhLjq46uV9qB833CdW0C target))
+                    if (!expanders.TryGetValue(recordID, out DGExpander target))
                     {
                         break;
                     }
@@ -292,17 +292,17 @@ namespace bravelia.MDF.V3
                         // whole record, id included, is passed on.
                         reader.BaseStream.Position = readerPos;
                     }
-                    if (!target.nSJ6uxxEigf(reader, target.ijk6ua2SPhP.getRecordSize()))
+                    if (!target.move(reader, target.cgBlock.getRecordSize()))
                     {
                         break;
                     }
                 }
             }
             catch (IOException) { }
-            foreach (g63lHZ6uSfNIPwsPLj3C.OhLjq46uV9qB833CdW0C item in expanders.Values)
+            foreach (DGExpander item in expanders.Values)
             {
                 // Only groups for which this check succeeds become new data groups.
-                if(item.xck6u95G8fS())
+                if(item.read())
                 {
                     dgBlocks.Add(new DGBLOCK(this, item));
                 }

@@ -8,6 +8,7 @@ namespace bravelia.MDF.V3
  using System.Text;
  using bravelia.ASAP2.Properties;
  using bravelia.Helpers;
+using bravelia.ASAP2.Helpers;
  public sealed class HDBLOCK : BLOCKBASE, IHDBLOCK, IDisposable
  {
   #region Fields
@@ -76,8 +77,8 @@ namespace bravelia.MDF.V3
     br.BaseStream.Position = dgPos;
     DGBLOCK dg = new DGBLOCK(this, br, references, byteOrder);
     references[dgPos] = dg;
-    DGBlocks.AddRange(dg.getDGBlocks());
-    dgPos = dg.Next;
+    DGBlocks.AddRange(dg.splitByRecordID());
+    dgPos = dg.nextDGBlockLink;
    }
    #endregion
    // The text links are read after the data groups have moved the stream position, so TXBLOCK must

@@ -5,6 +5,7 @@ using System.ComponentModel.Design;
 using System.IO;
 using System.Text;
 using bravelia.Helpers;
+using bravelia.ASAP2.Helpers;
 using static bravelia.Helpers.Tools;
 
 namespace bravelia.MDF.V3 {
@@ -179,7 +180,7 @@ namespace bravelia.MDF.V3 {
         public override string ToString() => Id;
     }
 
-    public sealed class TXBLOCK : BLOCKBASE {
+    public sealed partial class TXBLOCK : BLOCKBASE {
 
         /// <summary>
         /// A link of 0 means the block has no text, and Text stays empty. The reader is moved to
@@ -467,7 +468,7 @@ namespace bravelia.MDF.V3 {
         /// </summary>
         void IDependencyBlock.createDependencies(System.Collections.Generic.IDictionary<long, IMDFBlock> references) {
             for (int i = Dependencies.Count - 1; i >= 0; i--) {
-                if (!Dependencies[i].Resolve(references)) {
+                if (!Dependencies[i].createDependencies(references)) {
                     Dependencies.RemoveAt(i);
                 }
             }

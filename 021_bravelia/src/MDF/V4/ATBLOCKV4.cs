@@ -72,11 +72,11 @@ namespace bravelia.MDF.V4
             // position, away from this block's data.
             br.ReadUInt32(); // reserved
             // link1
-            filename = new TXBLOCKV4(br, posFilename).txData;
+            filename = new TXBLOCKV4(br, posFilename).Text;
             // link2
-            mimeType = new TXBLOCKV4(br, posMimeType).txData;
+            mimeType = new TXBLOCKV4(br, posMimeType).Text;
             // link3
-            Comment = new TXBLOCKV4(br, posComment).txData;
+            Comment = new TXBLOCKV4(br, posComment).Text;
         }
 
         #region properties

@@ -20,6 +20,7 @@ namespace bravelia.MDF.V4
         protected internal const string SD = "SD";
         protected internal const string MD = "MD";
         protected internal const string SYNC_TYPE = "Sync type";
+        protected internal const long EMPTY_LINK = 0;
         protected internal ulong mNoLinks;
 
         protected internal BLOCKBASEV4()

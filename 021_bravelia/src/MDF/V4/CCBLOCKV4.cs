@@ -7,7 +7,6 @@ namespace bravelia.MDF.V4 {
     using bravelia.ASAP2.Helpers;
     using bravelia.Helpers;
     using bravelia.MDF;
-    using bravelia.MDF.V4.TextBlock;
 
     public sealed class CCBLOCKV4 : BLOCKBASEV4, ICCBLOCK, IMDFComment, IMDFBlock {
 
@@ -119,7 +118,7 @@ namespace bravelia.MDF.V4 {
                 }
                 string[] values = new string[link.Length - 4];
                 for (int i = 0; i < values.Length; i++) {
-                    values[i] = new TextBlockHandler(br, link[i + 4]).Text;
+                    values[i] = new TXBLOCKV4(br, link[i + 4]).Text;
                 }
                 for (int i = 0; i < _TabSize; i++) {
                     KeyValuePairs[keys[i]] = values[i];
@@ -142,7 +141,7 @@ namespace bravelia.MDF.V4 {
                 case ConversionType.Rational: noParams = _TabSize; break;
                 case ConversionType.TabInt: ReadTabValues(); break;
                 case ConversionType.Tab: ReadTabValues(); break;
-                case ConversionType.TextFormula: if (link.Length > 4) Formula = new TextBlockHandler(br, link[4]).Text; break;
+                case ConversionType.TextFormula: if (link.Length > 4) Formula = new TXBLOCKV4(br, link[4]).Text; break;
                 case ConversionType.TextTable: readTextTable(); break;
                 case ConversionType.TextRange: ReadRangeValues(); break;
 
@@ -157,9 +156,9 @@ namespace bravelia.MDF.V4 {
 
             // Name, unit and comment are resolved only after all fixed data has been read, because
             // each text block is fetched through its link.
-            Name = new TextBlockHandler(br, _nameTXBLOCK).Text;
-            _Unit = new TextBlockHandler(br, _unitTXBLOCK).Text;
-            _Comment = new TextBlockHandler(br, _commentTXBLOCK).Text;
+            Name = new TXBLOCKV4(br, _nameTXBLOCK).Text;
+            _Unit = new TXBLOCKV4(br, _unitTXBLOCK).Text;
+            _Comment = new TXBLOCKV4(br, _commentTXBLOCK).Text;
 
             // A link of 0 means there is no inverse conversion. The recursion shares
             // visitedBlocks, so a cycle throws instead of looping.
@@ -194,7 +193,7 @@ namespace bravelia.MDF.V4 {
                 string[] texts = new string[link.Length - 4];
 
                 for (int i = 0; i < texts.Length; i++) 
-                    texts[i] = new TextBlockHandler(br, link[i + 4]).Text;
+                    texts[i] = new TXBLOCKV4(br, link[i + 4]).Text;
 
                 // Every text except the last is keyed to the range at the same index. The last
                 // text is the default.
@@ -311,7 +310,7 @@ namespace bravelia.MDF.V4 {
                     case ConversionType.TextFormula:
                         BlockSize += sizeof(double);
                         bw.BaseStream.Position = pos + BlockSize;
-                        subBlocks.Add(new TextBlockHandler(Formula, false).writeBlock(bw, true));
+                        subBlocks.Add(new TXBLOCKV4(Formula, false).writeBlock(bw, true));
                         break;
                     case ConversionType.TabInt:
                     case ConversionType.Tab:
@@ -326,10 +325,10 @@ namespace bravelia.MDF.V4 {
                         BlockSize += TabSize * 2 * sizeof(double) + sizeof(double);
                         bw.BaseStream.Position = pos + BlockSize;
                         foreach (string txt in KeyValuePairs.Values)
-                            subBlocks.Add(new TextBlockHandler(txt, false).writeBlock(bw, true));
+                            subBlocks.Add(new TXBLOCKV4(txt, false).writeBlock(bw, true));
                         // The default text is written as the final link, which matches where the
                         // reader expects it.
-                        subBlocks.Add(new TextBlockHandler(DefaultText, false).writeBlock(bw, true));
+                        subBlocks.Add(new TXBLOCKV4(DefaultText, false).writeBlock(bw, true));
                         break;
                     case ConversionType.TextRange:
                         TabSize = (ushort)(KeyValuePairs.Count + 1);
@@ -343,11 +342,11 @@ namespace bravelia.MDF.V4 {
             }
 
             if (!String.IsNullOrEmpty(Name))
-                _nameTXBLOCK = new TextBlockHandler(Name, false).writeBlock(bw, true);
+                _nameTXBLOCK = new TXBLOCKV4(Name, false).writeBlock(bw, true);
             if (!String.IsNullOrEmpty(Unit))
-                _unitTXBLOCK = new TextBlockHandler(Unit, false).writeBlock(bw, true);
+                _unitTXBLOCK = new TXBLOCKV4(Unit, false).writeBlock(bw, true);
             if (!String.IsNullOrEmpty(Comment))
-                _commentTXBLOCK = new TextBlockHandler(Comment, false).writeBlock(bw, true);
+                _commentTXBLOCK = new TXBLOCKV4(Comment, false).writeBlock(bw, true);
             if (InvCCBlock != null)
                 _invCCBLOCK = ((IMDFBlock)InvCCBlock).writeBlock(bw, true);
 

@@ -130,11 +130,11 @@ namespace bravelia.MDF.V4
                 var cn = new CNBLOCKV4(this, br, references);
                 references[pointer] = cn;
                 CNBlocks.Add(cn);
-                pointer = cn.next;
+                pointer = cn.nextCNBlockAdress;
             }
             CNBlocks.Sort((x, y) => ((x.AddOffset + x.BitOffset / 8).CompareTo(y.AddOffset + y.BitOffset / 8)));
 
-            AcquisitionName = new TXBLOCKV4(br, nameRef).getText();
+            AcquisitionName = new TXBLOCKV4(br, nameRef).Text;
 
             // Data Link
             pointer = sourceRef;
@@ -154,7 +154,7 @@ namespace bravelia.MDF.V4
                 pointer = sr.next;
             }
 
-            Comment = new TXBLOCKV4(br, commentRef).getText();
+            Comment = new TXBLOCKV4(br, commentRef).Text;
         }
 
         public CGBLOCKV4(IDGBLOCK dgBlock, string comment = null) : base("CG", 104, 6)

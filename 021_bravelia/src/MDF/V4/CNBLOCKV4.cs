@@ -13,7 +13,7 @@ namespace bravelia.MDF.V4
 		private readonly List<long> addressAttachments = new List<long>();
 
 		private string unit;
-		private gPJR356uXAIqTLmyT4p4.FoTr516uPGv22pDifSBE dataCache;
+		private MemoryManager dataCache;
 		private readonly CNcomment komment;
 		private string name;
 		private string comment = string.Empty;
@@ -268,19 +268,19 @@ namespace bravelia.MDF.V4
 			}
 
 			// longname ascii
-			Name = new TOwMj96K7rlRFjUL9wDU.tYMC7d6KyApSSTkQf4vT(br, linkName).NoV6KbXgtim();
+			Name = new TXBLOCKV4(br, linkName).Text;
 
 			// unit ascii
-			unit = new TOwMj96K7rlRFjUL9wDU.tYMC7d6KyApSSTkQf4vT(br, linkUnit).NoV6KbXgtim();
+			unit = new TXBLOCKV4(br, linkUnit).Text;
 
 			// comment ascii/xml
-			Comment = new TOwMj96K7rlRFjUL9wDU.tYMC7d6KyApSSTkQf4vT(br, linkComment).NoV6KbXgtim();
+			Comment = new TXBLOCKV4(br, linkComment).Text;
 
 			if (!string.IsNullOrEmpty(Comment))
 			{
 				// A comment that does not parse as structured metadata is kept as plain text in
 				// TX.
-				komment = CNcomment.LcM6Fs1BvBV(Comment) ?? new CNcomment { TX = Comment };
+				komment = CNcomment.ToChannelNames(Comment) ?? new CNcomment { TX = Comment };
 			}
 
 			// source information
@@ -345,8 +345,8 @@ namespace bravelia.MDF.V4
 							SDBlock = new DZBLOCKV4(br, out byte[] data);
 							// The cache is created on first use. HL and DL readers may already
 							// have filled it through the ref parameter.
-							dataCache ??= new gPJR356uXAIqTLmyT4p4.FoTr516uPGv22pDifSBE();
-							dataCache.npT6uy4xBy5((DZBLOCKV4)SDBlock, data);
+							dataCache ??= new MemoryManager();
+							dataCache.set((DZBLOCKV4)SDBlock, data);
 						}
 						break;
 				}
@@ -700,7 +700,7 @@ namespace bravelia.MDF.V4
 			var linkTXName = 0L;
 			if (!string.IsNullOrEmpty(Name))
 			{
-				var txBlock = new bravelia.MDF.V4.TOwMj96K7rlRFjUL9wDU.tYMC7d6KyApSSTkQf4vT(Name, false);
+				var txBlock = new TXBLOCKV4(Name, false);
 				linkTXName = txBlock.writeBlock(bw);
 			}
 
@@ -708,7 +708,7 @@ namespace bravelia.MDF.V4
 			var linkUnitTXBlock = 0L;
 			if (!string.IsNullOrEmpty(Unit))
 			{
-				var txBlock = new bravelia.MDF.V4.TOwMj96K7rlRFjUL9wDU.tYMC7d6KyApSSTkQf4vT(Unit, false);
+				var txBlock = new TXBLOCKV4(Unit, false);
 				linkUnitTXBlock = txBlock.writeBlock(bw);
 			}
 
@@ -717,7 +717,7 @@ namespace bravelia.MDF.V4
 			if (!string.IsNullOrEmpty(Comment))
 			{
 				// comment can be either plain text, or xml
-				var txBlock = new bravelia.MDF.V4.TOwMj96K7rlRFjUL9wDU.tYMC7d6KyApSSTkQf4vT(Comment, true);
+				var txBlock = new TXBLOCKV4(Comment, true);
 				linkCommentBlock = txBlock.writeBlock(bw);
 			}
 

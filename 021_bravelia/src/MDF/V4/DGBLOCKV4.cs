@@ -66,8 +66,8 @@ namespace bravelia.MDF.V4
                 pos = cgBlock.next;
             }
 
-            TXBlockV4 dgComment = new TXBlockV4(br, dgCommentPos);
-            comment = dgComment.getText();
+            TXBLOCKV4 dgComment = new TXBLOCKV4(br, dgCommentPos);
+            comment = dgComment.Text;
         }
 
         public DGBLOCKV4()
@@ -109,7 +109,7 @@ namespace bravelia.MDF.V4
             bw.BaseStream.Position += BlockSize;
 
             long dgCommentPos = 0, dataStart = 0;
-            if (!string.IsNullOrEmpty(Comment)) dgCommentPos = new TXBlockV4(Comment, false).writeBlock(bw, true);
+            if (!string.IsNullOrEmpty(Comment)) dgCommentPos = new TXBLOCKV4(Comment, false).writeBlock(bw, true);
             // save cgBlocks and retrieve first block position
             long cgFirstPos = CGBlocks.Count > 0 ? bw.BaseStream.Position : 0;
             for (int i = 0; i < CGBlocks.Count; i++) CGBlocks[i].writeBlock(bw, i == CGBlocks.Count - 1);

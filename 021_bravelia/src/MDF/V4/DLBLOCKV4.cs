@@ -57,7 +57,7 @@ namespace bravelia.MDF.V4
             this.offsets.AddRange(offsets);
         }
 
-        internal DLBLOCKV4(BinaryReader br, ref CorrectFormatV4.PostProcessReader reader)
+        internal DLBLOCKV4(BinaryReader br, ref MemoryManager reader)
         {
             positions = new List<Position>();
             dataBlocks = new List<BLOCKBASEV4>();
@@ -80,19 +80,19 @@ namespace bravelia.MDF.V4
                 br.BaseStream.Position = pointer;
                 switch (blockBase.Id)
                 {
-                    case BLOCKID.DT:
+                    case DT:
                         {
                             DTBLOCKV4 dt = new DTBLOCKV4(br);
                             DataBlocks.Add(dt);
-                            reader?.preProcessCNBlocks(dt, br);
+                            reader?.set(dt, br);
                         }
                         break;
-                    case BLOCKID.DZ:
+                    case DZ:
                         {
                             DZBLOCKV4 dz = new DZBLOCKV4(br, out byte[] compressedData);
                             DataBlocks.Add(dz);
-                            reader = reader ?? new CorrectFormatV4.PostProcessReader();
-                            reader.cacheStreamForLaterReading(dz, compressedData);
+                            reader = reader ?? new MemoryManager(DataBlocks, br);
+                            reader.set(dz, compressedData);
                         }
                         break;
                 }

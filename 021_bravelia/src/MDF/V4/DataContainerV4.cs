@@ -77,7 +77,7 @@ namespace bravelia.MDF.V4
                             {
                                 DLBLOCKV4 dl = new DLBLOCKV4(br, ref mReader);
                                 Blocks.Add(dl);
-                                blockOffset = dl.next;
+                                blockOffset = dl.nextPos;
                             }
                             break;
                         case DZ:

@@ -120,7 +120,7 @@ namespace bravelia.MDF.V4
                 br.BaseStream.Position = pos;
                 FHBLOCKV4 fhBlock = new FHBLOCKV4(br);
                 FHBlocks.Add(fhBlock);
-                pos = fhBlock.next;
+                pos = fhBlock._fhNext;
             }
 
             pos = chFirst;
@@ -129,7 +129,7 @@ namespace bravelia.MDF.V4
                 br.BaseStream.Position = pos;
                 CHBLOCKV4 chBlock = new CHBLOCKV4(br);
                 CHBlocks.Add(chBlock);
-                pos = chBlock.next;
+                pos = chBlock._chNext;
             }
 
             pos = atFirst;
@@ -139,7 +139,7 @@ namespace bravelia.MDF.V4
                 ATBLOCKV4 atBlock = new ATBLOCKV4(br);
                 references[pos] = atBlock;
                 ATBlocks.Add(atBlock);
-                pos = atBlock.next;
+                pos = atBlock.nextATBlockPos;
             }
 
             pos = evFirst;
@@ -149,13 +149,13 @@ namespace bravelia.MDF.V4
                 EVBLOCKV4 evBlock = new EVBLOCKV4(br);
                 references[pos] = evBlock;
                 EVBlocks.Add(evBlock);
-                pos = evBlock.next;
+                pos = evBlock._evNext;
             }
 
             // Comment is read last; the TX block is built from commentPos, which stays 0 when the
             // file has no comment link.
-            TXBlockV4 block = new TXBlockV4(br, commentPos);
-            Comment = block.getText();
+            TXBLOCKV4 block = new TXBLOCKV4(br, commentPos);
+            Comment = block.Text;
         }
 
         /// <summary>
@@ -313,7 +313,7 @@ namespace bravelia.MDF.V4
             long fhFirstPos = 0, chFirstPos = 0, atFirstPos = 0, evFirstPos = 0, commentPos = 0;
 
             // comment blocks
-            if (!string.IsNullOrEmpty(Comment)) commentPos = new TXBlockV4(Comment, false).writeBlock(bw, true);
+            if (!string.IsNullOrEmpty(Comment)) commentPos = new TXBLOCKV4(Comment, false).writeBlock(bw, true);
             // data group blocks
             long dgFirstPos = DGBlocks.Count > 0 ? bw.BaseStream.Position : 0;
             for (int i = 0; i < DGBlocks.Count; i++)

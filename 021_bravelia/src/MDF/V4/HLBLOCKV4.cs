@@ -37,7 +37,7 @@ namespace bravelia.MDF.V4
 
                 DLBLOCKV4 dlBlock = new DLBLOCKV4(br, ref mReader);
                 DLBlocks.Add(dlBlock);
-                offset = dlBlock.next;
+                offset = dlBlock.nextPos;
             };
         }
 

@@ -17,7 +17,7 @@ namespace bravelia.MDF.V4 {
         /// <summary>
         /// Builds the header comment from its XML text using the shared serializer.
         /// </summary>
-        internal static HDcomment ToHeader(string value) => Parse<HDcomment>(_serializer, value);
+        internal static HDcomment ToHeader(string value) => deserialize<HDcomment>(_serializer, value);
 
         protected internal override string serialize() => serialize(_serializer);
 
@@ -38,7 +38,7 @@ namespace bravelia.MDF.V4 {
 
         public string user_name;
 
-        internal static FHcomment ToFileHistory(string value) => Parse<FHcomment>(_serializer, value);
+        internal static FHcomment ToFileHistory(string value) => deserialize<FHcomment>(_serializer, value);
 
         protected internal override string serialize() => serialize(_serializer);
 
@@ -89,7 +89,7 @@ namespace bravelia.MDF.V4 {
         [DefaultValue(null)]
         public string protocol;
 
-        internal static SIcomment ParseSI(string value) => Parse<SIcomment>(_serializer, value);
+        internal static SIcomment ParseSI(string value) => deserialize<SIcomment>(_serializer, value);
 
         protected internal override string serialize() => serialize(_serializer);
 
@@ -114,7 +114,7 @@ namespace bravelia.MDF.V4 {
         [DefaultValue(MONOTONY_TYPE.NotSet)]
         public MONOTONY_TYPE axis_monotony;
 
-        internal static CNcomment ToChannelNames(string value) => Parse<CNcomment>(_serializer, value);
+        internal static CNcomment ToChannelNames(string value) => deserialize<CNcomment>(_serializer, value);
 
         protected internal override string serialize() => serialize(_serializer);
 

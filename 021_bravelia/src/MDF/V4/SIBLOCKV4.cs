@@ -84,9 +84,9 @@ namespace bravelia.MDF.V4
             Bus = (BusType)br.ReadByte();
             Flags = (SourceFlags)br.ReadByte();
 
-            Name = new TXBLOCKV4(br, nameRef).getText();
-            Path = new TXBLOCKV4(br, pathRef).getText();
-            Comment = new TXBLOCKV4(br, commentRef).getText();
+            Name = new TXBLOCKV4(br, nameRef).Text;
+            Path = new TXBLOCKV4(br, pathRef).Text;
+            Comment = new TXBLOCKV4(br, commentRef).Text;
         }
 
         internal SIBLOCKV4(SourceType source, BusType bus = BusType.NONE, string name = null, string path = null, string comment = null,

@@ -140,12 +140,12 @@ namespace bravelia.MDF.V4
             // When more blocks follow, the next block starts right after this block's raw data, so
             // the next link is set to that position.
             if (!isLast)
-                nextBlockPos = posPostRawData; // set data continues before block to write it as link
+                next = posPostRawData; // set data continues before block to write it as link
             // Jump back to fill in the reserved header, then return to the end so the caller keeps
             // writing after the raw data.
             bw.BaseStream.Position = pos;
             base.writeBlock(bw);
-            bw.Write(nextBlockPos);
+            bw.Write(next);
             bw.Write(posLinksRaw);
             bw.Write(NrOfRedSamples);
             bw.Write(LenOfTimeInt);
