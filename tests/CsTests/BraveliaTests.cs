@@ -1,0 +1,138 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Runtime.InteropServices;
+using System.Text;
+using bravelia.MDF;
+using Xunit;
+
+public class BraveliaTests
+{
+    static readonly double[] Times = { 0.0, 0.1, 0.2 };
+    static readonly ushort[] Raw = { 100, 200, 300 };
+
+    static byte[] Text(string s, int size)
+    {
+        var b = new byte[size];
+        Encoding.ASCII.GetBytes(s, 0, s.Length, b, 0);
+        return b;
+    }
+
+    // Writes values at a position: byte[], string (ASCII), and numbers as their own type.
+    static void Put(BinaryWriter w, long pos, params object[] values)
+    {
+        w.BaseStream.Position = pos;
+        foreach (object v in values)
+        {
+            switch (v)
+            {
+                case byte[] b: w.Write(b); break;
+                case string s: w.Write(Encoding.ASCII.GetBytes(s)); break;
+                case byte x: w.Write(x); break;
+                case ushort x: w.Write(x); break;
+                case short x: w.Write(x); break;
+                case uint x: w.Write(x); break;
+                case int x: w.Write(x); break;
+                case ulong x: w.Write(x); break;
+                case long x: w.Write(x); break;
+                case double x: w.Write(x); break;
+            }
+        }
+    }
+
+    static void Records(BinaryWriter w, long pos)
+    {
+        w.BaseStream.Position = pos;
+        for (int i = 0; i < Times.Length; i++) { w.Write(Times[i]); w.Write(Raw[i]); }
+    }
+
+    // MDF 3.30: a time channel (double) and "speed" (uint16 at byte 8, phys = 10 + 0.5 raw, rpm).
+    static string MakeMdf3()
+    {
+        string file = Path.Combine(Path.GetTempPath(), "bravelia_" + Guid.NewGuid().ToString("N") + ".mdf");
+        using (var w = new BinaryWriter(File.Create(file)))
+        {
+            Put(w, 0, "MDF     ", "3.30    ", "TEST    ", (ushort)0, (ushort)0, (ushort)330, (ushort)1252, new byte[32]);
+            Put(w, 64, "HD", (ushort)208, 272u, 0u, 0u, (ushort)1, "16:12:2026", "10:00:00", Text("Tester", 32), Text("ELVENO", 32), Text("Bench", 32), Text("Engine", 32), 0UL, (short)0, (ushort)0, new byte[32]);
+            Put(w, 272, "DG", (ushort)28, 0u, 300u, 0u, 900u, (ushort)1, (ushort)0, 0u);
+            Put(w, 300, "CG", (ushort)30, 0u, 330u, 0u, (ushort)0, (ushort)2, (ushort)10, (uint)Times.Length, 0u);
+            Put(w, 330, "CN", (ushort)228, 558u, 0u, 0u, 0u, 0u, (ushort)1, Text("time", 32), new byte[128], (ushort)0, (ushort)64, (ushort)3, (ushort)0, 0.0, 0.0, 0.0, 0u, 0u, (ushort)0);
+            Put(w, 558, "CN", (ushort)228, 0u, 786u, 0u, 0u, 0u, (ushort)0, Text("speed", 32), new byte[128], (ushort)64, (ushort)16, (ushort)0, (ushort)0, 0.0, 0.0, 0.0, 0u, 0u, (ushort)0);
+            Put(w, 786, "CC", (ushort)62, (ushort)1, 0.0, 200.0, Text("rpm", 20), (ushort)0, (ushort)2, 10.0, 0.5);
+            Records(w, 900);
+        }
+        return file;
+    }
+
+    // MDF 4.10 with the same channels, the data in one DT block.
+    static string MakeMdf4()
+    {
+        string file = Path.Combine(Path.GetTempPath(), "bravelia_" + Guid.NewGuid().ToString("N") + ".mf4");
+        using (var w = new BinaryWriter(File.Create(file)))
+        {
+            Put(w, 0, "MDF     ", "4.10    ", "TEST    ", 0u, (ushort)410, new byte[34]);
+            Put(w, 64, "##HD", 0u, 104L, 6L, 168L, 0L, 0L, 0L, 0L, 0L, 0UL, (short)0, (short)0, (byte)0, (byte)0, (byte)0, (byte)0, 0.0, 0.0);
+            Put(w, 168, "##DG", 0u, 64L, 4L, 0L, 232L, 1000L, 0L, (byte)0, new byte[7]);
+            Put(w, 232, "##CG", 0u, 104L, 6L, 0L, 336L, 0L, 0L, 0L, 0L, 0UL, (ulong)Times.Length, (ushort)0, (ushort)0, 0u, 10u, 0u);
+            Put(w, 336, "##CN", 0u, 160L, 8L, 496L, 0L, 800L, 0L, 0L, 0L, 0L, 0L, (byte)2, (byte)1, (byte)4, (byte)0, 0u, 64u, 0u, 0u, (byte)0, (byte)0, (ushort)0, new byte[48]);
+            Put(w, 496, "##CN", 0u, 160L, 8L, 0L, 0L, 832L, 0L, 656L, 0L, 864L, 0L, (byte)0, (byte)0, (byte)0, (byte)0, 8u, 16u, 0u, 0u, (byte)0, (byte)0, (ushort)0, new byte[48]);
+            Put(w, 656, "##CC", 0u, 96L, 4L, 0L, 0L, 0L, 0L, (byte)1, (byte)0, (ushort)0, (ushort)0, (ushort)2, 0.0, 0.0, 10.0, 0.5);
+            Put(w, 800, "##TX", 0u, 32L, 0L, Text("time", 8));
+            Put(w, 832, "##TX", 0u, 32L, 0L, Text("speed", 8));
+            Put(w, 864, "##TX", 0u, 32L, 0L, Text("rpm", 8));
+            Put(w, 1000, "##DT", 0u, 24L + 10 * Times.Length, 0L);
+            Records(w, 1024);
+        }
+        return file;
+    }
+
+    [Theory]
+    [InlineData(3)]
+    [InlineData(4)]
+    public void MdfLogReadsBackChannelValuesAndTimes(int version)
+    {
+        string file = version == 3 ? MakeMdf3() : MakeMdf4();
+        using (MDFReader mdf = MDFReader.open(file, null))
+        {
+            Assert.Equal(version == 3 ? MDFType.MDF3 : MDFType.MDF4, mdf.ID.Type);
+            Assert.Equal(0.2, mdf.getLength(), 6);
+            ICNBLOCK speed = mdf.OpenChannels.Find(c => c.Name == "speed");
+            Assert.Equal(ChannelType.Data, speed.ChannelType);
+            Assert.Equal("rpm", speed.Unit);
+
+            Assert.True(mdf.getRawData(0, 0.15, speed, out IList<RawDataRecord> raw, out DataLimits rawLimits));
+            Assert.Equal(2, raw.Count);
+            Assert.Equal(0.1, rawLimits.Max, 6);
+
+            uint[] count = { 10 };
+            IntPtr[] buffer = { Marshal.AllocHGlobal(DataPoint.Size * 10) };
+            try
+            {
+                Assert.True(mdf.getData(ValueObjectFormat.PhyValues, 0, mdf.getLength(), new[] { speed }, count, buffer, out _, out DataLimits[] values));
+                Assert.Equal(3u, count[0]);
+                for (int i = 0; i < 3; i++)
+                {
+                    Assert.Equal(Times[i], MDFReader.getDatafromMemory(buffer[0], i).X, 6);
+                    Assert.Equal(10 + 0.5 * Raw[i], MDFReader.getDatafromMemory(buffer[0], i).Y, 6);
+                }
+                Assert.Equal(160.0, values[0].Max, 6);
+            }
+            finally
+            {
+                Marshal.FreeHGlobal(buffer[0]);
+            }
+            if (version == 3)
+                Assert.Equal("Tester", ((bravelia.MDF.V3.HDBLOCK)mdf.Header).Author);
+        }
+    }
+
+    [Fact]
+    public void DamagedMdfHeaderIsRefused()
+    {
+        string file = MakeMdf3();
+        byte[] bytes = File.ReadAllBytes(file);
+        Encoding.ASCII.GetBytes("XYZ").CopyTo(bytes, 0);
+        File.WriteAllBytes(file, bytes);
+        Assert.Throws<InvalidDataException>(() => MDFReader.open(file, null));
+    }
+}
