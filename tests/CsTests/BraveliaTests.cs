@@ -4,6 +4,7 @@ using System.IO;
 using System.Runtime.InteropServices;
 using System.Text;
 using bravelia.MDF;
+using bravelia.Helpers;
 using Xunit;
 
 public class BraveliaTests

@@ -20,7 +20,7 @@ namespace bravelia.ASAP2
             set { m_text = value; }
         }
 
-        internal override bool initialize(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             // Returns false when no parameters follow the keyword, leaving Text unset.
             if (startIndex == parameterList.Count)

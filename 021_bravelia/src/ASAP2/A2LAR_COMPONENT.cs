@@ -32,7 +32,7 @@ namespace bravelia.ASAP2
         {
         }
 
-        internal override bool parse(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int index = startIndex;
             this.ComponentType = parameterList[index++];

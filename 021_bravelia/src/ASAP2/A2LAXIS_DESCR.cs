@@ -181,7 +181,7 @@ namespace bravelia.ASAP2
 				// True only when no own format was ever stored and the conversion resolves to one
 				// of the two shared compu method instances; reference comparison is used, not
 				// equality.
-				return _Format == null && (ReferenceEquals(RefCompuMethod, A2LCOMPU_METHOD.mDefaultCompuMethod) || ReferenceEquals(RefCompuMethod, A2LCOMPU_METHOD.UU06jxTTF5f));
+				return _Format == null && (ReferenceEquals(RefCompuMethod, A2LCOMPU_METHOD.mDefaultCompuMethod) || ReferenceEquals(RefCompuMethod, A2LCOMPU_METHOD.mErrorCompuMethod));
 			}
 		}
 
@@ -425,7 +425,7 @@ namespace bravelia.ASAP2
 		/// limits. Optional keyword groups follow in any order, each taking its own arguments.
 		/// Fields are set directly, not through the setters, so no caches are cleared here.
 		/// </summary>
-		internal override bool sr2nn0tCsef(A2LParser parser, ref List<string> parameterList, int startIndex)
+		internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
 		{
 			var e = startIndex;
 			AxisType = parse2Enum<AXIS_TYPE>(parameterList[e++], parser);

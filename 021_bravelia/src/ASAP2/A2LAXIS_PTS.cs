@@ -184,7 +184,7 @@ namespace bravelia.ASAP2
         public override int getSize()
         {
             // The size is computed for MaxAxisPoints elements, not for the number actually in use.
-            return calcRecordSize(int.MaxValue, RefRecordLayout, null, MaxAxisPoints);
+            return findMaxLayoutItemSize(int.MaxValue, RefRecordLayout, null, MaxAxisPoints);
         }
 
         /// <summary>
@@ -192,11 +192,11 @@ namespace bravelia.ASAP2
         /// </summary>
         /// <param name="parameterList"></param>
         /// <param name="startIndex"></param>
-        internal override bool sr2nn0tCsef(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             // The base class reads the leading tokens. Name and description take the first two
             // slots, so this type's own fields start at startIndex + 2.
-            base.sr2nn0tCsef(parser, ref parameterList, startIndex);
+            base.parseInternal(parser, ref parameterList, startIndex);
 
             // The positional order is fixed: address, input quantity, record layout, max diff,
             // conversion, max axis points, lower limit, upper limit.

@@ -33,7 +33,7 @@ namespace bravelia.ASAP2
             set { m_signExtend = value; }
         }
 
-        internal override bool initialize(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int i = startIndex;
             // Keywords may appear in any order; unknown tokens are skipped one at a time.

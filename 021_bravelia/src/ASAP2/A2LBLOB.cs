@@ -59,9 +59,9 @@ namespace bravelia.ASAP2
 
         #region methods
 
-        internal override bool parseParameters(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
-            base.parseParameters(parser, ref parameterList, startIndex);
+            base.parseInternal(parser, ref parameterList, startIndex);
             // After the two header entries, the address and size are the fixed fields.
             int serCount = startIndex + 2;
             Address = (uint)parameterList[serCount++].parse2IntVal();

@@ -77,7 +77,7 @@ namespace bravelia.ASAP2
         /// fixed number of following tokens; a short list throws out of range instead of returning
         /// false.
         /// </summary>
-        internal override bool parse2node(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int i = startIndex;
             // The cast to ushort drops the higher bits, so a value such as 0x10001 becomes 1.

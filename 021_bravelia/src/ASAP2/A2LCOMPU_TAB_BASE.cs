@@ -33,7 +33,7 @@ namespace bravelia.ASAP2
         /// Reads the name, escaped description and conversion type in that order, starting at
         /// startIndex. Any further parameters are left for subclasses.
         /// </summary>
-        internal override bool sr2nn0tCsef(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int i = startIndex;
             Name = parameterList[i++];

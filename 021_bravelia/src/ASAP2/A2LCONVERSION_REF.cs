@@ -148,7 +148,7 @@ namespace bravelia.ASAP2
         }
 
         [Browsable(false)]
-        public bool IsFormatNotSet { get { return mFormat == null && (RefCompuMethod == A2LCOMPU_METHOD.mDefaultCompuMethod || RefCompuMethod == A2LCOMPU_METHOD.UU06jxTTF5f); } }
+        public bool IsFormatNotSet { get { return mFormat == null && (RefCompuMethod == A2LCOMPU_METHOD.mDefaultCompuMethod || RefCompuMethod == A2LCOMPU_METHOD.mErrorCompuMethod); } }
 
         [Category("Data")]
         [XmlAttribute]

@@ -51,7 +51,7 @@ namespace bravelia.ASAP2
 						// value inherited from the typedef.
 						if (!string.IsNullOrEmpty(ov.InputQuantity))
 							axes[i - 1].InputQuantity = ov.InputQuantity;
-						if (ov.Monotony != Monotony.NOT_SET)
+						if (ov.Monotony != MONOTONY_TYPE.NotSet)
 						{
 							axes[i - 1].Monotony = ov.Monotony;
 						}
@@ -195,7 +195,7 @@ namespace bravelia.ASAP2
 			List<A2LAXIS_DESCR> axes = getNodeList<A2LAXIS_DESCR>(false);
 			// Size of one value; for ASCII and VAL_BLK it is scaled by the element count, for
 			// example a 2-byte value with 8 elements gives 16.
-			int size = getValueSize(int.MaxValue, RefRecordLayout, axes, 0);
+			int size = findMaxLayoutItemSize(int.MaxValue, RefRecordLayout, axes, 0);
 			switch (CharType)
 			{
 				case CHAR_TYPE.ASCII:
@@ -206,9 +206,9 @@ namespace bravelia.ASAP2
 			return size;
 		}
 
-		internal override bool Read(A2LParser parser, ref List<string> parameterList, int startIndex)
+		internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
 		{
-			base.Read(parser, ref parameterList, startIndex);
+			base.parseInternal(parser, ref parameterList, startIndex);
 			// The two fields before this are taken by the base Read; the fixed fields follow in
 			// this order.
 			int i = startIndex + 2;
@@ -308,7 +308,7 @@ namespace bravelia.ASAP2
 
 					case A2LC_MatrixDim:
 						// The parser moves i past all the matrix dimensions it reads.
-						MatrixDim = A2LParser.parseMatrixDim(ref i, ref parameterList);
+						MatrixDim = A2LParser.parseIntArray(ref i, ref parameterList);
 						break;
 				}
 			}
@@ -419,7 +419,7 @@ namespace bravelia.ASAP2
 					if (LowerLimitEx != UpperLimitEx)
 						sb.Append($"Limits(ext):\t{LowerLimitEx}..{UpperLimitEx} {fncUnit}" + "\n");
 				}
-				if (A2LCOMPU_METHOD.mDefaultCompuMethod != RefCompuMethod && A2LCOMPU_METHOD.mNoCompuMethod != RefCompuMethod)
+				if (A2LCOMPU_METHOD.mDefaultCompuMethod != RefCompuMethod && A2LCOMPU_METHOD.mDefaultCompuMethod != RefCompuMethod)
 				{
 					sb.Append("Conversion:\t" + mConversion + "\n");
 				}

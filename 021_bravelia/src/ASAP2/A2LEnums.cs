@@ -157,7 +157,10 @@ namespace bravelia.ASAP2 {
         IN_EP_RESERR_DAQ_EVSERV,
         XCP_ON_SxI,
         FRAMING,
-		CANAPE_EXT
+		CANAPE_EXT,
+        CONFIG,
+        ROOT,
+        AXIS
     }
 
     /// <summary>
@@ -301,7 +304,8 @@ namespace bravelia.ASAP2 {
         ASCII,
         UTF8,
         UTF16,
-        UTF32
+        UTF32,
+        UNDEFINED = -1
     }
 
     /// <summary>
@@ -318,7 +322,8 @@ namespace bravelia.ASAP2 {
         [Description("Alternate with Y")]
         ALTERNATE_WITH_Y,
         [Description("Alternate curves")]
-        ALTERNATE_CURVES
+        ALTERNATE_CURVES,
+        INVALID
     }
 
     public enum INDEX_ORDER {

@@ -19,7 +19,7 @@ namespace bravelia.ASAP2
             private set { m_list = value; }
         }
 
-        internal override bool initialize(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int i=startIndex;
             // Every remaining parameter is a value; none are skipped and order is kept.

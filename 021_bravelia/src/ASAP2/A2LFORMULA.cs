@@ -28,7 +28,7 @@ namespace bravelia.ASAP2
             set { this.m_formulaInv = value; }
         }
 
-        internal override bool initialize(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
         {
             int i = startIndex;
             // The first parameter is always read, so a call with startIndex at the end of the list

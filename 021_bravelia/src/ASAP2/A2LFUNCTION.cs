@@ -99,7 +99,7 @@ namespace bravelia.ASAP2
 
         #region Methods
 
-        internal override bool build(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
 		{
 			// A FUNCTION has no base build call; the name and the long identifier come first, and
 			// each is read here directly.

@@ -86,7 +86,7 @@ namespace bravelia.ASAP2
 
         #region Methods
 
-        internal override bool build(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
 		{
 			int param = startIndex;
 			Name = parameterList[param++];

@@ -58,7 +58,7 @@ namespace bravelia.ASAP2 {
        }
        // The generic node is swapped in the parent's children for the typed node, but only when
        // parsing succeeds. After the swap this instance is detached.
-       if (ccpSC != null && ccpSC.read(parser, ref parameterList, count))
+       if (ccpSC != null && ccpSC.parseInternal(parser, ref parameterList, count))
        {
         Parent.Childs.Remove(this);
         Parent.Childs.Add(ccpSC);
@@ -89,7 +89,7 @@ namespace bravelia.ASAP2 {
          kwpSC = null;
          break;
        }
-       if (kwpSC != null && kwpSC.read(parser, ref parameterList, count))
+       if (kwpSC != null && kwpSC.parseInternal(parser, ref parameterList, count))
        {
         Parent.Childs.Remove(this);
         Parent.Childs.Add(kwpSC);
@@ -105,7 +105,7 @@ namespace bravelia.ASAP2 {
       // content.
       try {
        A2LCANAPE_EXT ce = new A2LCANAPE_EXT(Parent, StartLine, EndLine);
-       ce.read(parser, ref parameterList, count);
+       ce.parseInternal(parser, ref parameterList, count);
        Parent.Childs.Remove(this);
        Parent.Childs.Add(ce);
        return;

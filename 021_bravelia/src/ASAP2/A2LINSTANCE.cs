@@ -81,11 +81,11 @@ namespace bravelia.ASAP2
             }
         }
 
-        internal override bool parse(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             // The base parse reads the leading entries; this class skips the first two and starts
             // at the typedef name.
-            base.parse(parser, ref parameterList, startIndex);
+            base.parseInternal(parser, ref parameterList, startIndex);
             int index = startIndex + 2;
             // Positional part: typedef name, then address, both required before the optional
             // keywords.
@@ -108,7 +108,7 @@ namespace bravelia.ASAP2
                         this.mDisplayName = parameterList[index++];
                         continue;
                     case "MATRIX_DIM":
-                        this.MatrixDim = A2LParser.parseMatrixDim(ref index, ref parameterList);
+                        this.MatrixDim = A2LParser.parseIntArray(ref index, ref parameterList);
                         continue;
                     case "MAX_REFRESH":
                         // MAX_REFRESH takes two values: the scaling unit first, then the rate,

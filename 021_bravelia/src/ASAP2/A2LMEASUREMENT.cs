@@ -288,11 +288,11 @@ namespace bravelia.ASAP2
         /// Build the MEASUREMENT element from the parsed parameters
         /// </summary>
         /// <returns></returns>
-        internal override bool build(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             // The base build consumes the name and the long identifier, so the fixed fields start
             // two parameters further on.
-            base.build(parser, ref parameterList, startIndex);
+            base.parseInternal(parser, ref parameterList, startIndex);
 
             int param = startIndex + 2;
 
@@ -372,7 +372,7 @@ namespace bravelia.ASAP2
                         mMemorySegmentRef = parameterList[param++];
                         break;
                     case A2LC_MatrixDim:
-                        MatrixDim = A2LParser.readMatrixDim(ref param, ref parameterList);
+                        MatrixDim = A2LParser.parseIntArray(ref param, ref parameterList);
                         break;
                     case "ARRAY_SIZE":
                         arraySize = (int)parameterList[param++].parse2IntVal();
@@ -660,7 +660,7 @@ namespace bravelia.ASAP2
 
                 // The conversion line is left out when the reference is the default compu method
                 // or the identity compu method.
-                if (A2LCOMPU_METHOD.mDefaultCompuMethod != RefCompuMethod && A2LCOMPU_METHOD.mIdentCompuMethod != RefCompuMethod)
+                if (A2LCOMPU_METHOD.mDefaultCompuMethod != RefCompuMethod && A2LCOMPU_METHOD.mDefaultCompuMethod != RefCompuMethod)
                     sb.Append($"Conversion:\t{mConversion}\n");
 
                 // Check for DIM

@@ -45,7 +45,7 @@ namespace bravelia.ASAP2
 
 		#region ==================== INTERNALS ===========================
 
-		internal override bool sr2nn0tCsef(A2LParser parser, ref List<string> parameterList, int startIndex)
+		internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
 		{
 			int i = startIndex;
 			PrgType = parse2Enum<PRG_TYPE>(parameterList[i++], parser);

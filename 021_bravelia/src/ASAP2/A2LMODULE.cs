@@ -28,6 +28,8 @@ namespace bravelia.ASAP2
 
         #region Properties
 
+        private string description;
+
         [XmlAttribute]
         [Category("Data"), Editor(typeof(MultilineStringEditor), typeof(UITypeEditor))]
         public string Description
@@ -40,7 +42,7 @@ namespace bravelia.ASAP2
 
         #region Methods
 
-        internal override bool internNewNode(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             // The first two parameters from startIndex onwards are the name and the escaped
             // description, so at least two must be present.

@@ -45,9 +45,9 @@ namespace bravelia.ASAP2
 				// Conversions and axis descriptions are refreshed after the new byte order is
 				// stored, so they read the new value.
 				foreach(A2LCONVERSION_REF convRef in module.getNodeList<A2LCONVERSION_REF>())
-					convRef.updateThis();
+					convRef.resetByteOrder();
 				foreach(A2LAXIS_DESCR axis in module.getNodeList<A2LAXIS_DESCR>())
-					axis.updateThis();
+					axis.resetAutoProperties();
 			}
 	    }
 
@@ -63,9 +63,11 @@ namespace bravelia.ASAP2
 		nameof(ALIGNMENT_TYPE.FLOAT64_IEEE) + "=4, " + nameof(ALIGNMENT_TYPE.INT64) + "=5.")]
 		public int[] Alignments { get; set; }
 
+		internal static readonly int[] DEFAULT_ALIGNMENTS = { 1, 2, 4, 4, 8, 8, 2 };
+
 		#region ==================== INTERNALS ===========================
 
-		internal override bool sr2nn0tCsef(A2LParser parser, ref List<string> parameterList, int startIndex)
+		internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
 		{
 			int i = startIndex;
 			Comment = parameterList[i++];

@@ -16,6 +16,8 @@ namespace bravelia.ASAP2
         #region private data
 
         protected internal const string RESOLUTION_MATCH = @"(\d+)(\w+)";
+        protected internal const string mCategoryData = "Data";
+        protected internal static readonly int[] DEFAULT_OFFSETS = { -1, -1, -1, -1, -1 };
 
         protected internal const string A2LC_ByteOrder = "BYTE_ORDER";
         protected internal const string A2LC_Deposit = "DEPOSIT";
@@ -390,7 +392,7 @@ namespace bravelia.ASAP2
             set
             {
                 mChangedType = value;
-                getParent<A2LPROJECT>()?.notifyChange(A2LChangedType.Changed, this);
+                getParent<A2LPROJECT>()?.onModifiedUpward(A2LChangedType.Changed, this);
             }
         }
 
@@ -449,7 +451,7 @@ namespace bravelia.ASAP2
             childNode.Parent = this;
             if (!setState) return;
             childNode.ChangedType = A2LChangedType.Added;
-            getParent<A2LPROJECT>()?.notifyChange(A2LChangedType.Added, childNode);
+            getParent<A2LPROJECT>()?.onModifiedUpward(A2LChangedType.Added, childNode);
         }
 
         /// <summary>
@@ -993,7 +995,7 @@ namespace bravelia.ASAP2
         /// matches in earlier children only when it comes first in the list; otherwise recursion
         /// into earlier children can return a deeper node first.
         /// </summary>
-        public T getNode<T>(bool recursive) where T : A2LNODE
+        public T getNode<T>(bool recursive = false) where T : A2LNODE
         {
             if (Childs == null)
                 return null;
@@ -1160,7 +1162,7 @@ namespace bravelia.ASAP2
                 A2LPROJECT project = getParent<A2LPROJECT>();
                 if (project != null)
                 {
-                    string text = project.getContextDescriptionAndHeaderText(this);
+                    string text = project.getAdditiveDescription(this);
                     if (!string.IsNullOrEmpty(text))
                         sb.Append("\n\n" + text);
                 }
@@ -1316,7 +1318,7 @@ namespace bravelia.ASAP2
             // the module check below and getParent still work after the node is detached.
             bool removed = node?.Parent?.Childs.Remove(node) == true;
             if (removed)
-                node.getParent<A2LPROJECT>()?.notifyChange(A2LChangedType.Removed, node);
+                node.getParent<A2LPROJECT>()?.onModifiedUpward(A2LChangedType.Removed, node);
 
             // Only named nodes that sit directly under a module are registered in the project
             // dictionaries, so every other node stops here after the plain removal.

@@ -84,7 +84,7 @@ namespace bravelia.ASAP2
 
         public sealed override bool IsInstanced => StartLine == int.MaxValue - 1;
 
-        internal override bool setWithParameters(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int index = startIndex;
             // Expects at least two parameters from startIndex: the name, then the escaped

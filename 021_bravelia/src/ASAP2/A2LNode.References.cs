@@ -169,7 +169,7 @@ namespace bravelia.ASAP2
             }
         }
 
-        internal override bool setWithParameters(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             // Returns false when no names follow the keyword.
             if (startIndex == parameterList.Count)
@@ -188,7 +188,7 @@ namespace bravelia.ASAP2
                 return;
             this.mReferencedNodes = null;
             getParent<A2LREFBASE>()?.resetReferences();
-            getParent<A2LPROJECT>()?.onProjectChanged(A2LChangedType.Changed, this);
+            getParent<A2LPROJECT>()?.onModifiedUpward(A2LChangedType.Changed, this);
         }
 
         public string Description => null;

@@ -23,7 +23,7 @@ namespace bravelia.ASAP2
         /// Accepts any parameters without reading them, and sealed so subclasses cannot start
         /// parsing them.
         /// </summary>
-        internal sealed override bool setWithParameters(A2LParser parser, ref List<string> parameterList, int startIndex) => true;
+        internal sealed override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex) => true;
 
         /// <summary>
         /// Replaces Content with the whole collected text; the parser arguments are not used here.

@@ -114,7 +114,7 @@ namespace bravelia.ASAP2
             set => this.monotony = value;
         }
 
-        internal override bool parse(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int index = startIndex;
             this.Name = parameterList[index++];

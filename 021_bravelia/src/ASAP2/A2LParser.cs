@@ -6,6 +6,7 @@ using bravelia.Helpers;
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using System.Text;
 using System.Text.RegularExpressions;
 
@@ -95,6 +96,17 @@ namespace bravelia.ASAP2
 			bool result = onParsingCompleted(lines, (uint)(Environment.TickCount - startTime));
 			if (result)
 			{
+				// The nodes that complete themselves once the whole file is read.
+				List<A2LNODE> nodes = m_Project.getNodeList<A2LNODE>(true);
+				foreach (IAsap2StdEnd module in m_Project.getNodeList<A2LMODULE>())
+					module.AddStdObligatoryObjects(this);
+				foreach (IA2LDependent node in nodes.OfType<IA2LDependent>())
+					node.buildInternalReferences(this);
+				foreach (IA2LObject node in nodes.OfType<IA2LObject>())
+					node.BuildCrossReferences(this);
+				foreach (IParserCallback node in nodes.OfType<IParserCallback>())
+					node.execute(this);
+				((IA2LParserFinished)m_Project).onParsingFinished(this);
 				onParserMessage(new ParserEventArgs(m_Project, MessageType.Information, string.Format(Resources.strStartCheckingLinks)));
 				check_consistency();
 			}
@@ -355,7 +367,7 @@ namespace bravelia.ASAP2
 								bool result = true;
 								try
 								{
-									result = curInfo.Node.parseTokens(this, ref tokenList, curInfo.LineIndex);
+									result = curInfo.Node.parseInternal(this, ref tokenList, curInfo.LineIndex);
 								}
 								catch (FormatException e)
 								{
@@ -406,12 +418,11 @@ namespace bravelia.ASAP2
 									curInfo.Comment.Length = index;
 							}
 
-							var node = A2LNODE.createA2LNodeForName(this, curInfo.Node, sToken, lineBegin, ifDataCount > 0);
+							var node = A2LNODE.create(this, curInfo.Node, sToken, lineBegin, ifDataCount > 0);
 							curInfo = new NodeInfo(node, tokenList.Count);
 							if (m_Project == null && A2LType.PROJECT == node.Type)
 								m_Project = node as A2LPROJECT;
 							deleteParsingFaultyNode = !(node is A2LIF_DATA) && node is A2LUNSUPPORTEDNODE;
-							A2LNODE.canHaveData(node, true);
 							nodeStack.Push(curInfo); // parent node
 						}
 						else if (readRest)  // add rest of tokens to list
@@ -536,7 +547,7 @@ namespace bravelia.ASAP2
 
 						if (node is A2LCONVERSION_REF cr)
 						{
-							if (cr.RefCompuMethod == A2LCOMPU_METHOD.EMPTY)
+							if (cr.RefCompuMethod == A2LCOMPU_METHOD.mErrorCompuMethod)
 								onParserMessage(new ParserEventArgs(cr, MessageType.Error, string.Format(Resources.strMissingCompuMethod, cr.Conversion)));
 							if (!string.IsNullOrEmpty(cr.Format))
 							{
@@ -558,7 +569,7 @@ namespace bravelia.ASAP2
 						}
 						else if (node is A2LAXIS_DESCR ad)
 						{
-							if (ad.RefCompuMethod == A2LCOMPU_METHOD.EMPTY)
+							if (ad.RefCompuMethod == A2LCOMPU_METHOD.mErrorCompuMethod)
 								onParserMessage(new ParserEventArgs(node, MessageType.Error, string.Format(Resources.strMissingCompuMethod, ad.Conversion)));
 							if (!string.IsNullOrEmpty(ad.InputQuantity) && ad.InputQuantity != "NO_INPUT_QUANTITY" && ad.RefMeasurement == null)
 								onParserMessage(new ParserEventArgs(node, MessageType.Error, string.Format(Resources.strMissingInputQuantity, ad.InputQuantity)));
@@ -952,6 +963,12 @@ namespace bravelia.ASAP2
 			}
 			ParserMessage?.Invoke(this, e);
 		}
+
+		/// <summary>
+		/// Names a file the user should look at (the code of formulas that did not compile).
+		/// </summary>
+		internal void showFile(string fileName)
+			=> onParserMessage(new ParserEventArgs(m_Project, MessageType.Information, fileName));
 
 		private void onProgressChanged(A2LParserProgressEventArgs e)
 			=> ProgressChanged?.Invoke(this, e);

@@ -258,6 +258,7 @@ namespace bravelia.ASAP2
         #region Members
 
         private int[] _alignments;
+        private static readonly int[] emptyInts = new int[0];
         private List<ItemLayoutDesc> _entries;
         private int[] _alignments_;
         private FncValuesLayoutDesc _fncValues;
@@ -450,7 +451,7 @@ namespace bravelia.ASAP2
         /// Reads the record layout keywords in any order; each keyword consumes its own number of
         /// following parameters, so the list must hold them all or indexing throws.
         /// </summary>
-        internal override bool doHandleParam(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int idx = startIndex;
             // The first parameter is always the layout name; keywords follow it.

@@ -88,7 +88,7 @@ namespace bravelia.ASAP2
             set => this.symbolTypeLink = value;
         }
 
-        internal override bool parse(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int index = startIndex;
             this.Name = parameterList[index++];
@@ -103,7 +103,7 @@ namespace bravelia.ASAP2
                         this.Layout = this.parse2Enum<INDEX_MODE>(parameterList[index++], parser, false);
                         continue;
                     case "MATRIX_DIM":
-                        this.MatrixDim = A2LParser.parseMatrixDim(ref index, ref parameterList);
+                        this.MatrixDim = A2LParser.parseIntArray(ref index, ref parameterList);
                         continue;
                     case "SYMBOL_TYPE_LINK":
                         this.SymbolTypeLink = parameterList[index++];

@@ -103,7 +103,7 @@ namespace bravelia.ASAP2
         /// All seven entries are positional and required, in this order; there are no optional
         /// keywords, so a shorter list throws.
         /// </summary>
-        internal override bool parse(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int index = startIndex;
             this.Name = parameterList[index++];

@@ -23,7 +23,7 @@ namespace bravelia.ASAP2
         public string Description { get => _description; set => _description = value; }
 
 
-        internal override bool parse2node(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int i = startIndex;
 
@@ -113,9 +113,9 @@ namespace bravelia.ASAP2
         /// Parameter order is name, description, size, then optional items. The size is cast to
         /// uint, so a negative parsed value wraps around.
         /// </summary>
-        internal override bool parse2node(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
-            base.parse2node(parser, ref parameterList, startIndex);
+            base.parseInternal(parser, ref parameterList, startIndex);
 
             int i = startIndex + 2; // skip name, description,
 
@@ -165,9 +165,9 @@ namespace bravelia.ASAP2
             set { _symbolTypeLink = value; }
         }
 
-        internal override bool parse2node(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
-            base.parse2node(parser, ref parameterList, startIndex);
+            base.parseInternal(parser, ref parameterList, startIndex);
 
             // Restarts right after the description, so the size token and ADDRESS_TYPE tokens are
             // visited again; the switch ignores them because they match no case.

@@ -79,9 +79,9 @@ namespace bravelia.ASAP2
 
         #region methods
 
-        internal override bool parseParameters(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
-            base.parseParameters(parser, ref parameterList, startIndex);
+            base.parseInternal(parser, ref parameterList, startIndex);
             int serCount = startIndex + 2;
             InputQuantity = parameterList[serCount++];
             RecordLayout = parameterList[serCount++];

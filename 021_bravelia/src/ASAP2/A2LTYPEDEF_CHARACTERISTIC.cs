@@ -73,9 +73,9 @@ namespace bravelia.ASAP2
 
         #region methods
 
-        internal override bool parseParameters(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
-            base.parseParameters(parser, ref parameterList, startIndex);
+            base.parseInternal(parser, ref parameterList, startIndex);
             // Unlike the axis, the characteristic has no input quantity or point count among its
             // fixed fields. The type comes first, then the record layout.
             int serCount = startIndex + 2;
@@ -110,7 +110,7 @@ namespace bravelia.ASAP2
                     case A2LC_Number: Number = (int)parameterList[serCount++].parse2IntVal(); break;
                     case A2LC_BitMask: Bitmask = (ulong)parameterList[serCount++].parse2IntVal(); break;
                     case A2LC_DisplayId: DisplayName = parameterList[serCount++]; break;
-                    case A2LC_MatrixDim: MatrixDim = A2LParser.parseMatrixDim(ref serCount, ref parameterList); break;
+                    case A2LC_MatrixDim: MatrixDim = A2LParser.parseIntArray(ref serCount, ref parameterList); break;
                 }
             }
             return true;

@@ -114,11 +114,11 @@ namespace bravelia.ASAP2
 
         #region methods
 
-        internal override bool parseParameters(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             // The fixed fields start two entries past startIndex; parsing reads them in file
             // order, so changing the order shifts every later field.
-            base.parseParameters(parser, ref parameterList, startIndex);
+            base.parseInternal(parser, ref parameterList, startIndex);
             int serCount = startIndex + 2;
             DataType = parse2Enum<DATA_TYPE>(parameterList[serCount++], parser);
             Conversion = parameterList[serCount++];
@@ -148,7 +148,7 @@ namespace bravelia.ASAP2
                     case A2LC_Discrete: Discrete = true; break;
                     // parseMatrixDim advances serCount itself by however many dimension values
                     // follow.
-                    case A2LC_MatrixDim: MatrixDim = A2LParser.parseMatrixDim(ref serCount, ref parameterList); break;
+                    case A2LC_MatrixDim: MatrixDim = A2LParser.parseIntArray(ref serCount, ref parameterList); break;
                     case A2LC_Layout: Layout = parse2Enum<INDEX_MODE>(parameterList[serCount++], parser); break;
                     case A2LC_ADDRESS_TYPE: AddrType = parse2Enum<ADDR_TYPE>(parameterList[serCount++], parser); break;
                 }

@@ -40,7 +40,7 @@ namespace bravelia.ASAP2
 		/// Name, description, display and unit type are positional. REF_UNIT, UNIT_CONVERSION and
 		/// SI_EXPONENTS may follow in any order.
 		/// </summary>
-		internal override bool sr2nn0tCsef(A2LParser parser, ref List<string> parameterList, int startIndex)
+		internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
 		{
 			var e = startIndex;
 			Name = parameterList[e++];

@@ -49,7 +49,7 @@ namespace bravelia.ASAP2
 
 		#region Methods
 
-		internal override bool build(A2LParser parser, ref List<string> parameterList, int startIndex)
+		internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
 		{
 			// The name is the only fixed field here; the REF_GROUP list is not read by this build.
 			int param = startIndex;

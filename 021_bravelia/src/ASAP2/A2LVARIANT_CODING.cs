@@ -20,7 +20,7 @@ namespace bravelia.ASAP2
             set { m_varNaming = value; }
         }
 
-        internal override bool initialize(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int i = startIndex;
             // Unrecognised tokens are skipped one at a time, so their arguments are read as

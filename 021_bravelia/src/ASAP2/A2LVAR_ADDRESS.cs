@@ -17,7 +17,7 @@ namespace bravelia.ASAP2
             set { this.m_addresses = value; }
         }
 
-        internal override bool initialize(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int i = startIndex;
             while (i < parameterList.Count)

@@ -19,7 +19,7 @@ namespace bravelia.ASAP2
             set { m_values = value; }
         }
 
-        internal override bool initialize(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int i = startIndex;
             // The first parameter is the name; all others are criterion values in file order.

@@ -80,7 +80,7 @@ namespace bravelia.ASAP2
             }
         }
 
-        internal override bool initialize(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int i = startIndex;
             // Name and description are positional and must precede any keyword or value.

@@ -27,7 +27,7 @@ namespace bravelia.ASAP2
             set { value.getDict(this.ForbiddenDict); }
         }
 
-        internal override bool initialize(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int i = startIndex;
             // Parameters are read as name and value pairs; a repeated name keeps its last value,

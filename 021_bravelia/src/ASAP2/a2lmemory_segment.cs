@@ -24,7 +24,7 @@ namespace bravelia.ASAP2
         internal A2LMEMORY_SEGMENT(int startLine) : base(startLine)
         {
             // Cloned so that filling one segment's offsets never changes the shared default array.
-            mOffsets = (int[])cDefaultOffsets.Clone();
+            mOffsets = (int[])DEFAULT_OFFSETS.Clone();
         }
 
         [XmlAttribute, Category("Data"), Editor(typeof(MultilineStringEditor), typeof(System.Drawing.Design.UITypeEditor))]
@@ -49,7 +49,7 @@ namespace bravelia.ASAP2
         [Category("Data"), DefaultValue(null)]
         public int[] Offsets { get => mOffsets; set => mOffsets = value; }
 
-        internal override bool parse2Node(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int i = startIndex;
             Name = parameterList[i++];

@@ -76,7 +76,7 @@ namespace bravelia.ASAP2
         [Browsable(false)]
         public DictionaryProxy<string, string> SystemConstants_ { get => new DictionaryProxy<string, string>(SystemConstants); set => value.getDict(SystemConstants); }
 
-        internal override bool parse2Node(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int i = startIndex;
             Description = parameterList[i++].unescapeStr();

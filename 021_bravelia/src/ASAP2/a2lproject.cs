@@ -10,12 +10,12 @@ using System.Xml.Serialization;
 namespace bravelia.ASAP2
 {
 
-    public sealed class A2LPROJECT : A2LNAMEDNODE, IA2LDescription, IA2LParserFinished
+    public sealed class A2LPROJECT : A2LNAMEDNODE, IA2LDescription, IA2LParserFinished, IHaveModifications
     {
         /// <summary>
         /// Every project starts with a header child, created with the project's own start line.
         /// </summary>
-        internal A2LPROJECT(int startLine) : base(startLine) { _childs.Add(new A2LHEADER(startLine)); }
+        internal A2LPROJECT(int startLine) : base(startLine) { addChild(new A2LHEADER(startLine), false); }
         #region Properties
 
         #region Data
@@ -126,7 +126,7 @@ namespace bravelia.ASAP2
 
         #region Methods
 
-        internal override bool Update(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             // The first parameter is the project name and the second its description. At least two
             // parameters must follow startIndex.
@@ -170,7 +170,7 @@ namespace bravelia.ASAP2
                     {
                         // The second output of GetSymbol is discarded. Duplicate symbol names
                         // collapse into one entry because the result is a set.
-                        m.Add(mr.GetSymbol(out int _));
+                        m.Add(mr.getSymbolNameAndOffset(out int _));
                     }
                 }
             }
@@ -185,6 +185,11 @@ namespace bravelia.ASAP2
         /// <summary>
         /// Bubbles a change of a single node up to subscribers of the project-level event.
         /// </summary>
+        /// <summary>
+        /// A project just read counts as unchanged.
+        /// </summary>
+        void IHaveModifications.ResetModificationFlag(A2LParser parser) => ChangedType = A2LChangedType.None;
+
         internal void onModifiedUpward(A2LChangedType t, A2LNODE cause) =>
             ModelChanged?.Invoke(this, new ModelChangedEventArgs(t, cause));
 
@@ -314,7 +319,7 @@ namespace bravelia.ASAP2
 
         #region Methods
 
-        internal override bool Update(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             var idx = startIndex;
             // Comment is a mandatory parameters, flagged and stored directly

@@ -36,7 +36,7 @@ namespace bravelia.ASAP2
         /// file.
         /// </summary>
         public static readonly A2LCOMPU_METHOD mDefaultCompuMethod = new A2LCOMPU_METHOD(-2) { Name = NoCompuMethod };
-        internal static readonly A2LCOMPU_METHOD UU06jxTTF5f = new A2LCOMPU_METHOD(-1);
+        internal static readonly A2LCOMPU_METHOD mErrorCompuMethod = new A2LCOMPU_METHOD(-1);
 
         /// <summary>
         /// standard constructor
@@ -236,7 +236,7 @@ namespace bravelia.ASAP2
             }
         }
 
-        internal override bool sr2nn0tCsef(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
         {
             int counter = startIndex;
 
@@ -507,9 +507,9 @@ namespace bravelia.ASAP2
             set { value.getDict(Values); }
         }
 
-        internal override bool sr2nn0tCsef(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
         {
-            base.sr2nn0tCsef(parser, ref parameterList, startIndex);
+            base.parseInternal(parser, ref parameterList, startIndex);
             // Parameter indices relative to startIndex: 0 name, 1 description, 2 conversion type,
             // 3 pair count. Skipping three lands on the count, so any change to the base parse
             // order shifts every index read here.
@@ -537,7 +537,7 @@ namespace bravelia.ASAP2
                 // later pair is dropped, which is why Values.Count can fall short of pairCount.
                 if (Values.ContainsKey(x))
                 {
-                    parser.onParserMessage(new ParserEventArgs(this, MessageType.STRICT, string.Format(Properties.Resources.strVerbAlreadyExisting, x)));
+                    parser.onParserMessage(new ParserEventArgs(this, MessageType.Warning, string.Format(Properties.Resources.strVerbAlreadyExisting, x)));
                     continue;
                 }
                 Values[x] = y;
@@ -545,7 +545,7 @@ namespace bravelia.ASAP2
             // The pair count is checked only after all pairs are read, so a mismatch still leaves
             // a usable table and is reported instead of aborting the parse.
             if (Values.Count != pairCount)
-                parser.onParserMessage(new ParserEventArgs(this, MessageType.ERROR, string.Format(Properties.Resources.strNumberValuePairsInvalid, pairCount, Values.Count)));
+                parser.onParserMessage(new ParserEventArgs(this, MessageType.Error, string.Format(Properties.Resources.strNumberValuePairsInvalid, pairCount, Values.Count)));
             return true;
         }
 
@@ -622,9 +622,9 @@ namespace bravelia.ASAP2
             set { value.getDict(Verbs); }
         }
 
-        internal override bool sr2nn0tCsef(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
         {
-            base.sr2nn0tCsef(parser, ref parameterList, startIndex);
+            base.parseInternal(parser, ref parameterList, startIndex);
             int counter = startIndex + 3; // Skip name, display_identifier and num-value-pair
 
             long pairCount = parameterList[counter++].parse2IntVal();
@@ -643,13 +643,13 @@ namespace bravelia.ASAP2
                 string y = parameterList[counter++].unescapeStr();
                 if (Verbs.ContainsKey(x))
                 {
-                    parser.onParserMessage(new ParserEventArgs(this, MessageType.STRICT, string.Format(Properties.Resources.strVerbAlreadyExisting, x)));
+                    parser.onParserMessage(new ParserEventArgs(this, MessageType.Warning, string.Format(Properties.Resources.strVerbAlreadyExisting, x)));
                     continue;
                 }
                 Verbs[x] = y;
             }
             if (Verbs.Count != pairCount)
-                parser.onParserMessage(new ParserEventArgs(this, MessageType.ERROR, string.Format(Properties.Resources.strNumberValuePairsInvalid, pairCount, Verbs.Count)));
+                parser.onParserMessage(new ParserEventArgs(this, MessageType.Error, string.Format(Properties.Resources.strNumberValuePairsInvalid, pairCount, Verbs.Count)));
             return true;
         }
 
@@ -716,7 +716,7 @@ namespace bravelia.ASAP2
             set { value.getDict(Verbs); }
         }
 
-        internal override bool sr2nn0tCsef(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
         {
             int counter = startIndex;
             Name = parameterList[counter++];
@@ -741,7 +741,7 @@ namespace bravelia.ASAP2
                 }
             }
             if (Verbs.Count != pairCount)
-                parser.onParserMessage(new ParserEventArgs(this, MessageType.ERROR, string.Format(Properties.Resources.strNumberValuePairsInvalid, pairCount, Verbs.Count)));
+                parser.onParserMessage(new ParserEventArgs(this, MessageType.Error, string.Format(Properties.Resources.strNumberValuePairsInvalid, pairCount, Verbs.Count)));
             return true;
         }
 
@@ -812,7 +812,7 @@ namespace bravelia.ASAP2
             set { mVersion = value; }
         }
 
-        internal override bool sr2nn0tCsef(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
         {
             int counter = startIndex;
             Method = parameterList[counter++];
@@ -861,7 +861,7 @@ namespace bravelia.ASAP2
             set { mText = value; }
         }
 
-        internal override bool sr2nn0tCsef(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
         {
             int counter = startIndex;
             while (counter < parameterList.Count)
@@ -925,7 +925,7 @@ namespace bravelia.ASAP2
             set { mOrigin = value; }
         }
 
-        internal override bool sr2nn0tCsef(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
         {
             // An annotation with no parameters is reported as not parsed.
             if (startIndex == parameterList.Count)

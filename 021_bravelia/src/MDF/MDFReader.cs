@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Runtime.InteropServices;
+using bravelia.Helpers;
 using bravelia.MDF.V3;
 using bravelia.MDF.V4;
 

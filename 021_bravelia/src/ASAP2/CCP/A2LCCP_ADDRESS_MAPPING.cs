@@ -38,7 +38,7 @@ namespace bravelia.ASAP2.CCP {
         /// Parameter order is base address, then map address, then length. In the class example
         /// these are 0x77FF8000, 0x8000 and 0x1386.
         /// </summary>
-        internal override bool parseSpecific(A2LParser parser, ref List<string> parameterList, int startIndex) {
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex) {
             int i = startIndex;
             BaseAddress = (uint)parameterList[i++].parse2IntVal();
             MapAddress = (uint)parameterList[i++].parse2IntVal();

@@ -18,7 +18,7 @@ namespace bravelia.ASAP2.CCP {
         /// <summary>
         /// Dll stays null when the keyword has no parameter, and parsing still succeeds.
         /// </summary>
-        internal override bool parseSpecific(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex) {
+        internal override bool parseInternal(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex) {
             int i = startIndex;
             if (i < parameterList.Count) Dll = parameterList[i++];
             return true;

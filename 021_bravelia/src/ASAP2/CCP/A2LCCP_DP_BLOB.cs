@@ -40,7 +40,7 @@ namespace bravelia.ASAP2.CCP {
         /// Consumes exactly three tokens. A2LCCP_KP_BLOB skips startIndex + 3, so changing the
         /// count here shifts its raster parsing.
         /// </summary>
-        internal override bool parseSpecific(A2LParser parser, ref List<string> parameterList, int startIndex) {
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex) {
             int i = startIndex;
             AddressExt = (ushort)parameterList[i++].parse2IntVal();
             Address = (uint)parameterList[i++].parse2IntVal();

@@ -21,7 +21,7 @@ namespace bravelia.ASAP2.CCP {
         /// Two positional names are required, long then short. The list indexer throws if either is
         /// missing.
         /// </summary>
-        internal override bool parseSpecific(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex) {
+        internal override bool parseInternal(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex) {
             int i = startIndex;
             NameLong = parameterList[i++];
             NameShort = parameterList[i++];

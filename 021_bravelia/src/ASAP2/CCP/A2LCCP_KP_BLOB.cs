@@ -14,8 +14,8 @@ namespace bravelia.ASAP2.CCP {
 
         internal A2LCCP_KP_BLOB(A2LNODE parent, int startLine, int endLine, A2LType subType) : base(parent, startLine, endLine, subType) { }
 
-        internal override bool parseSpecific(A2LParser parser, ref List<string> parameterList, int startIndex) {
-            base.parseSpecific(parser, ref parameterList, startIndex);
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex) {
+            base.parseInternal(parser, ref parameterList, startIndex);
             // Skips the three tokens already read by the base parse.
             int i = startIndex + 3;
             // A set drops repeated raster numbers: RASTER 2 RASTER 2 yields a single entry.

@@ -66,7 +66,7 @@ namespace bravelia.ASAP2.CCP {
 
         internal A2LCCP_QP_BLOB(int startLine) : base(startLine) { }
 
-        internal override bool parseSpecific(A2LParser parser, ref List<string> parameterList, int startIndex) {
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex) {
             int i = startIndex;
             // DAQNo is the one required positional parameter. Everything after it is read as
             // keyword/value pairs in any order.

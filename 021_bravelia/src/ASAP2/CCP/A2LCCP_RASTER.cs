@@ -53,7 +53,7 @@ namespace bravelia.ASAP2.CCP {
         /// Five fixed positional parameters are required: long name, short name, event channel,
         /// scaling unit code, rate. Fewer makes the list indexer throw.
         /// </summary>
-        internal override bool parseSpecific(A2LParser parser, ref List<string> parameterList, int startIndex) {
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex) {
             int i = startIndex;
             NameLong = parameterList[i++];
             NameShort = parameterList[i++];

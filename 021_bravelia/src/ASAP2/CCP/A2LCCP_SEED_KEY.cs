@@ -35,7 +35,7 @@ namespace bravelia.ASAP2.CCP {
         /// Each DLL name is optional and positional (CAL, DAQ, PGM). Missing trailing names stay
         /// null and extra parameters are ignored, so parsing never fails here.
         /// </summary>
-        internal override bool parseSpecific(A2LParser parser, ref List<string> parameterList, int startIndex) {
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex) {
             int i = startIndex;
             if (i < parameterList.Count) CalDll = parameterList[i++];
             if (i < parameterList.Count) DaqDll = parameterList[i++];

@@ -58,7 +58,7 @@ namespace bravelia.ASAP2.CCP {
         /// Three fixed positional parameters are required: long name, scaling unit code, rate. The
         /// list indexer throws if any is missing.
         /// </summary>
-        internal override bool parseSpecific(A2LParser parser, ref List<string> parameterList, int startIndex) {
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex) {
             int i = startIndex;
             NameLong = parameterList[i++];
             // The unit code is narrowed to ushort before the enum cast. A code with no named

@@ -85,7 +85,7 @@ namespace bravelia.ASAP2.CCP
         uint canIDCmd;
         uint canIDResp;
         ushort stationAddress;
-        Helpers.BYTEORDER_TYPE byteOrder;
+        bravelia.Helpers.BYTEORDER_TYPE byteOrder;
         CCP_DAQ_MODE daqMode;
         CCP_ADDRESS_MODE consistency;
         CCP_ADDRESS_MODE addressExt;
@@ -110,7 +110,7 @@ namespace bravelia.ASAP2.CCP
         [Category("Data"), XmlAttribute, TypeConverter(typeof(TCHexType))]
         public ushort StationAddress { get => stationAddress; set => stationAddress = value; }
         [Category("Data"), XmlAttribute, TypeConverter(typeof(TCByteOrder))]
-        public Helpers.BYTEORDER_TYPE ByteOrder { get => byteOrder; set => byteOrder = value; }
+        public bravelia.Helpers.BYTEORDER_TYPE ByteOrder { get => byteOrder; set => byteOrder = value; }
         [Category("Data"), XmlAttribute, DefaultValue(CCP_DAQ_MODE.NotSet)]
         public CCP_DAQ_MODE DAQMode { get => daqMode; set => daqMode = value; }
         [Category("Data"), XmlAttribute, DefaultValue(CCP_ADDRESS_MODE.NotSet)]
@@ -129,7 +129,7 @@ namespace bravelia.ASAP2.CCP
         /// consuming exactly one value after it. Unknown tokens are skipped one at a time, so an
         /// unrecognised tag that carries a value makes that value be read as the next tag.
         /// </summary>
-        internal override Boolean checkParameters(A2LParser parser, ref List<String> parameterList, int startIndex)
+        internal override Boolean parseInternal(A2LParser parser, ref List<String> parameterList, int startIndex)
         {
             int i = startIndex;
             // /begin A2ML
@@ -191,7 +191,7 @@ namespace bravelia.ASAP2.CCP
             StationAddress = (ushort)parameterList[i++].parse2IntVal();
             // The number is cast straight to the enum, following the A2ML layout above where
             // MSB_FIRST is 0 and MSB_LAST is 1. An out-of-range number is stored as it is.
-            ByteOrder = (Helpers.BYTEORDER_TYPE)parameterList[i++].parse2IntVal();
+            ByteOrder = (bravelia.Helpers.BYTEORDER_TYPE)parameterList[i++].parse2IntVal();
             while (i < parameterList.Count)
             {
                 string param = parameterList[i++];
@@ -397,7 +397,7 @@ namespace bravelia.ASAP2.CCP
         /// Positional order is number, name, address extension, address, length. Every later token
         /// is OR-ed into PageType, so one page can carry several memory type flags.
         /// </summary>
-        internal override Boolean checkParameters(A2LParser parser, ref List<String> parameterList, int startIndex)
+        internal override Boolean parseInternal(A2LParser parser, ref List<String> parameterList, int startIndex)
         {
             int i = startIndex;
             // MOTOLA_HW_CCP_v2_2.a2l
@@ -455,7 +455,7 @@ namespace bravelia.ASAP2.CCP
         /// Only frequency, BTR0 and BTR1 are read, each clamped to its field width. Any trailing
         /// CAN number is ignored.
         /// </summary>
-        internal override Boolean checkParameters(A2LParser parser, ref List<String> parameterList, int startIndex)
+        internal override Boolean parseInternal(A2LParser parser, ref List<String> parameterList, int startIndex)
         {
             int i = startIndex;
             // MOTOLA_HW_CCP_v2_2.a2l
@@ -502,7 +502,7 @@ namespace bravelia.ASAP2.CCP
             }
         }
 
-        internal override Boolean checkParameters(A2LParser parser, ref List<String> parameterList, int startIndex)
+        internal override Boolean parseInternal(A2LParser parser, ref List<String> parameterList, int startIndex)
         {// PCP_SUM_CDC_ADD12_TI_600us_33600rpm_Ti_BASE_MR_SA.a2l
             //  /begin CHECKSUM_PARAMETERS 0x9001 0x22BB ;                      CHKSUM_PARAMS_Sec1: CHECKSUM_CALCULATION LIMIT
             //    0x0000 0x0900 0x00E0 0x4000 0x4000 0x00 0x00                   CHKSUM_PARAMS_Sec2: AL AH EL EH RL RH START_ADDRESS

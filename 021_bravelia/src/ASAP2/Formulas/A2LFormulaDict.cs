@@ -98,7 +98,7 @@ namespace bravelia.ASAP2.Formulas {
         }
 
         /// <summary>
-        /// Compiles in memory against system.dll and asap2if.dll from this assembly's directory.
+        /// Compiles in memory against System.dll and this library (which holds IEvaluator).
         /// The source is written to a temp file only on errors, so the reported line and column can
         /// be looked up. Returns null on any error.
         /// </summary>
@@ -110,7 +110,7 @@ namespace bravelia.ASAP2.Formulas {
                 CompilerParameters compilerParameters = new CompilerParameters();
                 compilerParameters.TreatWarningsAsErrors = compilerParameters.IncludeDebugInformation = false;
                 compilerParameters.GenerateInMemory = true;
-                compilerParameters.ReferencedAssemblies.AddRange(new string[] { "system.dll", Path.Combine(exePath, "asap2if.dll") });
+                compilerParameters.ReferencedAssemblies.AddRange(new string[] { "System.dll", Path.Combine(exePath, Path.GetFileName(thisAssembly.Location)) });
                 CompilerResults compile = codeProvider.CompileAssemblyFromSource(compilerParameters, new string[] { code });
                 if (compile.Errors?.Count > 0) {
                     File.WriteAllText(fileName, code);

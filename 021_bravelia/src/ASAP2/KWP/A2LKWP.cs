@@ -48,7 +48,7 @@ namespace bravelia.ASAP2.KWP {
             set { _copyPara = value; }
         }
 
-        internal override bool SetParameters(A2LParser parser, ref List<string> parameterList, int startIndex) {
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex) {
             int i = startIndex;
 
             // The first two tokens are mandatory and positional. A missing token throws rather
@@ -130,7 +130,7 @@ namespace bravelia.ASAP2.KWP {
             set { _copyPara = value; }
         }
 
-        internal override bool SetParameters(A2LParser parser, ref List<string> parameterList, int startIndex) {
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex) {
             int i = startIndex;
 
             RAMToFLASHMode = parse2Enum<KWP_FLASH_MODE>(parameterList[i++], parser);
@@ -210,7 +210,7 @@ namespace bravelia.ASAP2.KWP {
         /// The fixed token order is: flash mode, routine number, result kind, copy mode, diag mode.
         /// After these, the optional COPY_FRAME, RNC_RESULT and COPY_PARA byte groups follow.
         /// </summary>
-        internal override bool SetParameters(A2LParser parser, ref List<string> parameterList, int startIndex) {
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex) {
             int i = startIndex;
 
             RAMToFLASHMode = parse2Enum<KWP_FLASH_MODE>(parameterList[i++], parser);
@@ -308,7 +308,7 @@ namespace bravelia.ASAP2.KWP {
             set { _rncResult = value; }
         }
 
-        internal override bool SetParameters(A2LParser parser, ref List<string> parameterList, int startIndex) {
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex) {
             int i = startIndex;
 
             // The cast keeps the low 32 bits of the parsed value. That value is stored as a bit
@@ -411,7 +411,7 @@ namespace bravelia.ASAP2.KWP {
             set { _StartStopRoutineNo = value; }
         }
 
-        internal override bool SetParameters(A2LParser parser, ref List<string> parameterList, int startIndex) {
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex) {
             int i = startIndex;
 
             // The six timing values are positional and mandatory. Each narrowing cast keeps only
@@ -572,7 +572,7 @@ namespace bravelia.ASAP2.KWP {
             set { _qpBlob = value; }
         }
 
-        internal override bool SetParameters(A2LParser parser, ref List<string> parameterList, int startIndex) {
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex) {
             int i = startIndex;
 
             NameLong = parameterList[i++];

@@ -37,7 +37,7 @@ namespace bravelia.ASAP2.KWP
         /// ignored. A shorter list throws from the indexer. Each value is cast to uint without a
         /// range check.
         /// </summary>
-        internal override bool sr2nn0tCsef(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int index = startIndex;
             BaseAddress = (uint)parameterList[index++].parse2IntVal();

@@ -97,7 +97,7 @@ namespace bravelia.ASAP2.KWP
         //
         // Overrides: A2LNODE
         //
-        internal override bool sr2nn0tCsef(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
         {
             int i = startIndex;
             // Enum members cannot begin with a digit, so the token gets an underscore prefix to
@@ -157,7 +157,7 @@ namespace bravelia.ASAP2.KWP
         //
         // Overrides: A2LNODE
         //
-        internal override bool sr2nn0tCsef(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
         {
             int i = startIndex;
             Baudrate = (uint)parameterList[i++].parse2IntVal();
@@ -240,7 +240,7 @@ namespace bravelia.ASAP2.KWP
         //
         // Overrides: A2LNODE
         //
-        internal override bool sr2nn0tCsef(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
         {
             int i = startIndex;
             Mode = parse2Enum<KWP_PAGE_SWITCH_MODE>(parameterList[i++], parser);
@@ -310,7 +310,7 @@ namespace bravelia.ASAP2.KWP
         //
         // Overrides: A2LNODE
         //
-        internal override bool sr2nn0tCsef(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
         {
             int i = startIndex;
             Result = parse2Enum<KWP_FLASH_RESULT>(parameterList[i++], parser);
@@ -364,7 +364,7 @@ namespace bravelia.ASAP2.KWP
         //
         // Overrides: A2LNODE
         //
-        internal override bool sr2nn0tCsef(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
         {
             int i = startIndex;
             // Both identifiers are positional, ECU first and tester second.
@@ -407,7 +407,7 @@ namespace bravelia.ASAP2.KWP
         //
         // Overrides: A2LNODE
         //
-        internal override bool sr2nn0tCsef(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref System.Collections.Generic.List<string> parameterList, int startIndex)
         {
             int i = startIndex;
             System.Collections.Generic.List<KWP_TIME_DEF> tdList = new System.Collections.Generic.List<KWP_TIME_DEF>();

@@ -84,7 +84,7 @@ namespace bravelia.ASAP2.KWP
         /// number of following tokens. A section cut short at the end of the list throws
         /// ArgumentOutOfRangeException from the list indexer. The method always returns true.
         /// </summary>
-        internal override bool sr2nn0tCsef(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int index = startIndex;
             // The cast to ushort is unchecked, so only the low 16 bits are kept. For example,

@@ -27,7 +27,7 @@ namespace bravelia.ASAP2.KWP
         /// Reads three positional values from startIndex: address, location keyword, size. A list
         /// shorter than startIndex + 3 throws, because no count is checked before indexing.
         /// </summary>
-        internal override Boolean checkParameters(A2LParser parser, ref List<String> parameterList, int startIndex)
+        internal override Boolean parseInternal(A2LParser parser, ref List<String> parameterList, int startIndex)
         {
             int i = startIndex;
             // The parsed integer is cast to uint without a range check, so a negative value wraps
@@ -56,7 +56,7 @@ namespace bravelia.ASAP2.KWP
         /// Reads exactly two positional values from startIndex, address then length. Any further
         /// entries are ignored.
         /// </summary>
-        internal override Boolean checkParameters(A2LParser parser, ref List<String> parameterList, int startIndex)
+        internal override Boolean parseInternal(A2LParser parser, ref List<String> parameterList, int startIndex)
         {
             int i = startIndex;
             Address = (uint)parameterList[i++].parse2IntVal();

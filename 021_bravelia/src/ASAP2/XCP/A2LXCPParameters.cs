@@ -46,7 +46,7 @@ namespace bravelia.ASAP2.XCP
         [XmlAttribute]
         public ushort ODTSTIMBufferElementSize { get; set; }
 
-        internal override bool infiltrate(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int index = startIndex;
             // Values are read in fixed order from startIndex; each must be present, or indexing
@@ -73,7 +73,7 @@ namespace bravelia.ASAP2.XCP
         [Category("Data")]
         public byte ODT_STIM { get; set; }
 
-        internal override bool infiltrate(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int index = startIndex;
             // Both reserves are required and read in this order, clamped to 0..255.
@@ -113,7 +113,7 @@ namespace bravelia.ASAP2.XCP
         [DefaultValue(typeof(byte), "0")]
         public byte MinSTSTIM { get; set; }
 
-        internal override bool infiltrate(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int index = startIndex;
             // The enum name is the text after the last underscore of the token, so a token without
@@ -168,7 +168,7 @@ namespace bravelia.ASAP2.XCP
         [DefaultValue(typeof(ushort), "0")]
         public ushort MTABlockSizeAlign { get; set; }
 
-        internal override bool infiltrate(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int index = startIndex;
             while (index < parameterList.Count)
@@ -217,7 +217,7 @@ namespace bravelia.ASAP2.XCP
         [Description("Indicates if the timestamps are fixed.")]
         public bool IsFixed { get; set; }
 
-        internal override bool infiltrate(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int index = startIndex;
             // Ticks is cast without clamping; values above 65535 wrap.
@@ -240,6 +240,9 @@ namespace bravelia.ASAP2.XCP
 
     public sealed class A2LXCP_DAQ_LIST : A2LXCP_NODE
     {
+        [Category("Data")]
+        public bool Predefined { get; set; }
+
         private bool active;
 
         /// <summary>
@@ -305,7 +308,7 @@ namespace bravelia.ASAP2.XCP
         [Browsable(false)]
         internal bool NoFixedEvent { get; set; }
 
-        internal override bool infiltrate(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int index = startIndex;
             // The DAQ list number must come first; the optional keywords after it may appear in
@@ -385,7 +388,7 @@ namespace bravelia.ASAP2.XCP
             public byte BitOffset { get; set; }
         }
 
-        internal override bool infiltrate(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             const int ODT_ENTRY_SIZE = 7;
             int index = startIndex;

@@ -62,7 +62,7 @@ namespace bravelia.ASAP2.XCP
 		/// </summary>
 		/// <param name="parameterList"></param>
 		/// <param name="startIndex"></param>
-		internal override bool sr2nn0tCsef(A2LParser parser, ref List<string> parameterList, int startIndex)
+		internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
 		{
 			int i = startIndex;
 			// Three positional values are read: source, destination and length. The casts do not

@@ -89,7 +89,7 @@ namespace bravelia.ASAP2.XCP
 
         #region Methods
 
-        internal override bool parseParameters(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int pIdx = startIndex;
             // Keywords may come in any order; unknown tokens are skipped one at a time.
@@ -102,7 +102,7 @@ namespace bravelia.ASAP2.XCP
                     case A2LC_MAX_DLC:
                         // Values below 8 are raised to 8, so MaxDLC is never smaller than a
                         // classic CAN frame; e.g. 4 becomes 8 and 64 stays 64.
-                        MaxDLC = (ushort)Math.Max(8, (ushort)parameterList[pIdx++].parse2IntVal());
+                        MaxDLC = (ushort)Math.Max((ushort)8, (ushort)parameterList[pIdx++].parse2IntVal());
                         break;
 
                     case A2LC_CAN_FD_DATA_TRANSFER_BAUDRATE:

@@ -44,7 +44,7 @@ namespace bravelia.ASAP2.XCP
         [Category("Data")]
         public XCP_CLOCK_EPOCH Epoch { get; set; }
 
-        internal override bool _BuildNode(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int paramIdx = startIndex;
             // Reads exactly UUID.Length parameters, so the block must supply eight UUID bytes

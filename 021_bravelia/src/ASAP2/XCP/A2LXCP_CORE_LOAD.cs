@@ -22,7 +22,7 @@ namespace bravelia.ASAP2.XCP
         {
         }
 
-        internal override bool sr2nn0tCsef(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             var currIndex = startIndex;
             // A negative core number wraps in the uint cast.

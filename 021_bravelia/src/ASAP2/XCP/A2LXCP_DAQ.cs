@@ -13,6 +13,8 @@ namespace bravelia.ASAP2.XCP
 		/// The ushort.MaxValue defaults equal the DefaultValue attributes below, so properties left
 		/// unset are treated as default by designers and serializers.
 		/// </summary>
+		internal A2LXCP_DAQ(A2LXCP_DAQ src, A2LXCP_DAQ defined) : base(src, defined) { }
+
 		internal A2LXCP_DAQ(int startLine)
 			: base(startLine)
 		{
@@ -172,7 +174,7 @@ namespace bravelia.ASAP2.XCP
 		/// advancing once per value. Optional keywords follow in any order. Keywords that are flags
 		/// consume no value, and unknown keywords are skipped.
 		/// </summary>
-		internal override bool PARSE(A2LParser parser, ref List<string> parameterList, int startIndex)
+		internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
 		{
 			int i = startIndex;
 			// builtin components

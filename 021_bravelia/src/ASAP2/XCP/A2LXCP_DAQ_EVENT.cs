@@ -20,9 +20,9 @@ namespace bravelia.ASAP2.XCP
         {
         }
 
-        internal override bool sr2nn0tCsef(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
-            base.sr2nn0tCsef(parser, ref parameterList, startIndex);
+            base.parseInternal(parser, ref parameterList, startIndex);
             // A list named as the variable keyword holds no fixed events, so parsing stops here.
             // The case-insensitive match applies only when strict parsing is off.
             if (Name.Equals(A2LC_VARIABLE, Settings.Default.StrictParsing ? StringComparison.Ordinal : StringComparison.OrdinalIgnoreCase))

@@ -33,7 +33,7 @@ namespace bravelia.ASAP2.XCP
         [DefaultValue(XCP_ENDPOINT.NotSet)]
         public XCP_ENDPOINT EPType { get; set; }
 
-        internal override bool _BuildNode(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int paramIdx = startIndex;
             // The DAQ list number is cast without clamping, so values above 65535 wrap.

@@ -48,7 +48,7 @@ namespace bravelia.ASAP2.XCP
 		/// </summary>
 		/// <param name="parameterList"></param>
 		/// <param name="startIndex"></param>
-		internal override bool sr2nn0tCsef(A2LParser parser, ref List<string> parameterList, int startIndex)
+		internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
 		{
 			// Exactly two entries are read, read access first and then write access.
 			int i = startIndex;

@@ -83,7 +83,7 @@ namespace bravelia.ASAP2.XCP
 		/// </summary>
 		/// <param name="parameterList"></param>
 		/// <param name="startIndex"></param>
-		internal override bool sr2nn0tCsef(A2LParser parser, ref List<string> parameterList, int startIndex)
+		internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
 		{
 			// All six parameters are positional and required: number, name, then the CAL_PAG, DAQ,
 			// STIM and PGM states. A short list throws an out-of-range error.

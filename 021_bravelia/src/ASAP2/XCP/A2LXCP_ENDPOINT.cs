@@ -53,7 +53,7 @@ namespace bravelia.ASAP2.XCP
         [DefaultValue(typeof(UInt16), "0xFF")]
         public UInt16 HostBufferSize { get; set; }
 
-        internal override bool _BuildNode(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int paramIdx = startIndex;
             EPNo = (byte)Math.Min(parameterList[paramIdx++].parse2IntVal(), (UInt16)Byte.MaxValue);

@@ -115,7 +115,7 @@ namespace bravelia.ASAP2.XCP
         /// Expects at least eight entries from startIndex; fewer throws
         /// ArgumentOutOfRangeException. Always returns true.
         /// </summary>
-        internal override bool sr2nn0tCsef(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             var currIndex = startIndex;
             NameLong = parameterList[currIndex++];

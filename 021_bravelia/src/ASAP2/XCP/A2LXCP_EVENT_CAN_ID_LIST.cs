@@ -29,7 +29,7 @@ namespace bravelia.ASAP2.XCP
 
         [Category("Data")]
         [XmlAttribute]
-        [TypeConverter(typeof(Helpers.TCHexType))]
+        [TypeConverter(typeof(bravelia.Helpers.TCHexType))]
         public ushort EvtNo { get => eventNo; set => eventNo = value; }
 
         [Category("Data")]
@@ -39,7 +39,7 @@ namespace bravelia.ASAP2.XCP
 
         #region Methods
 
-        internal override bool parseParameters(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int idx = startIndex;
             EvtNo = (ushort)parameterList[idx++].parse2IntVal();

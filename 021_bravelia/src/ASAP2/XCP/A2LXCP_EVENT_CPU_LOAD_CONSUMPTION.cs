@@ -30,7 +30,7 @@ namespace bravelia.ASAP2.XCP
         /// Reads exactly three floats in the order DAQ, ODT, ODT entry; any later entries are
         /// ignored.
         /// </summary>
-        internal override bool sr2nn0tCsef(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             var currIndex = startIndex;
             DAQ_FACTOR = parameterList[currIndex++].parse2SingleVal();

@@ -25,7 +25,7 @@ namespace bravelia.ASAP2.XCP
         /// <summary>
         /// Reads exactly two floats in that order; fewer entries throw.
         /// </summary>
-        internal override bool sr2nn0tCsef(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             var currIndex = startIndex;
             ODT_FACTOR = parameterList[currIndex++].parse2SingleVal();

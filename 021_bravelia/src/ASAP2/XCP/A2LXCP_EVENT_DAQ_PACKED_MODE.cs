@@ -39,7 +39,7 @@ namespace bravelia.ASAP2.XCP
             _altSampleCounts = new List<ushort>();
         }
 
-        internal override bool sr2nn0tCsef(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             var currIndex = startIndex;
             GroupMode = this.parse2Enum<XCP_GROUP_MODE>(parameterList[currIndex++], parser, false);

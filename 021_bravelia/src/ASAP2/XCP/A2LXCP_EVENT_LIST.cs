@@ -35,7 +35,7 @@ namespace bravelia.ASAP2.XCP
         /// Walks the tokens after startIndex and collects the value that follows each EVENT
         /// keyword. Other tokens are skipped one at a time.
         /// </summary>
-        internal override bool readNameAddrPairs(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int pP = startIndex;
             // Stops one short of the end so that a trailing EVENT keyword never reads past the

@@ -26,7 +26,7 @@ namespace bravelia.ASAP2.XCP
         /// <summary>
         /// Reads exactly two entries from startIndex; any later ones are ignored.
         /// </summary>
-        internal override bool sr2nn0tCsef(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             var currIndex = startIndex;
             long val = parameterList[currIndex++].parse2IntVal();

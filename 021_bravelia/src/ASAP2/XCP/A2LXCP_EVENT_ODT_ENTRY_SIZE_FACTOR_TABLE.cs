@@ -21,7 +21,7 @@ namespace bravelia.ASAP2.XCP
         {
         }
 
-        internal override bool sr2nn0tCsef(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             var currIndex = startIndex;
             // A negative value wraps in the uint cast, so -1 becomes 4294967295.

@@ -21,7 +21,7 @@ namespace bravelia.ASAP2.XCP
         internal A2LXCP_FRAMING(int startLine) : base(startLine)
         { }
 
-        internal override bool _BuildNode(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int paramIdx = startIndex;
             // Casting to byte keeps only the low eight bits, so 0x1AB becomes 0xAB.

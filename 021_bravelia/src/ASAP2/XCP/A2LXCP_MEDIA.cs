@@ -41,7 +41,7 @@ namespace bravelia.ASAP2.XCP
 
         [XmlAttribute]
         [Category("Data")]
-        [TypeConverter(typeof(Helpers.TCHexType))]
+        [TypeConverter(typeof(bravelia.Helpers.TCHexType))]
         public ushort Version { get => version; set => version = value; }
 
         [Category("Data.XCPpLus")]

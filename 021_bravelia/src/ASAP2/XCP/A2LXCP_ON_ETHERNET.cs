@@ -73,7 +73,7 @@ namespace bravelia.ASAP2.XCP
 
         #region Methods
 
-        internal override bool parseParameters(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int idx = startIndex;
             // Version and port are positional and must come before any keyword.

@@ -111,7 +111,7 @@ namespace bravelia.ASAP2.XCP
         //
         // Overrides: A2LNODE
         //
-        internal override bool sr2nn0tCsef(A2LParser parser,
+        internal override bool parseInternal(A2LParser parser,
             ref System.Collections.Generic.List<string> parameterList, int startIndex)
         {
             int i = startIndex;

@@ -62,7 +62,7 @@ namespace bravelia.ASAP2.XCP
         [Category("Data")]
         public string InterfaceDescriptor { get; set; }
 
-        internal override bool _BuildNode(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int paramIdx = startIndex;
             Version = (ushort)Math.Min(parameterList[paramIdx++].parse2IntVal(), (UInt16)UInt16.MaxValue);

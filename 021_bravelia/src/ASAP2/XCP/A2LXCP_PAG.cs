@@ -19,6 +19,8 @@ namespace bravelia.ASAP2.XCP
         /// C'TOR
         /// </summary>
         /// <param name="startLine">Start position in document</param>
+        internal A2LXCP_PAG(A2LXCP_PAG src, A2LXCP_PAG defined) : base(src, defined) { }
+
         internal A2LXCP_PAG(int startLine)
             : base(startLine) { }
         #endregion
@@ -46,7 +48,7 @@ namespace bravelia.ASAP2.XCP
         /// The first token is the maximum segment count; every later token is only checked for the
         /// freeze keyword.
         /// </summary>
-        internal override bool readNameAddrPairs(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int pP = startIndex;
             // The cast keeps only the low byte, so an out-of-range value wraps instead of

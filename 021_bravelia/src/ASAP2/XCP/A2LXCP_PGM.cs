@@ -22,6 +22,8 @@ namespace bravelia.ASAP2.XCP
         /// C'TOR
         /// </summary>
         /// <param name="startLine">Start position in document</param>
+        internal A2LXCP_PGM(A2LXCP_PGM src, A2LXCP_PGM defined) : base(src, defined) { }
+
         internal A2LXCP_PGM(int startLine) : base(startLine) { }
         #endregion
 
@@ -65,7 +67,7 @@ namespace bravelia.ASAP2.XCP
         /// The token order is fixed: mode keyword, max sectors, max CTO, then an optional
         /// communication-mode block.
         /// </summary>
-        internal override bool readNameAddrPairs(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int pP = startIndex;
             // An unknown mode keyword leaves Mode as it was, but its token is still consumed.

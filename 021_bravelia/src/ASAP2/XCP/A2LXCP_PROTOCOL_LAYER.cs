@@ -146,6 +146,9 @@ namespace bravelia.ASAP2.XCP
 			OptionalCmds = new OptionalCommandSet(src.OptionalCmds.ToList());
 		}
 
+		internal A2LXCP_PROTOCOL_LAYER(A2LXCP_PROTOCOL_LAYER src, A2LXCP_PROTOCOL_LAYER defined) : base(src, defined) { }
+
+
 		internal A2LXCP_PROTOCOL_LAYER(int startLine)
 			: base(startLine)
 		{
@@ -161,7 +164,7 @@ namespace bravelia.ASAP2.XCP
 		/// <param name="parameterList"></param>
 		/// <param name="startIndex"></param>
 		/// <returns></returns>
-		internal override bool sr2nn0tCsef(A2LParser parser, ref List<string> parameterList, int startIndex)
+		internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
 		{
 			// Parameters are positional: the version, then seven timing values, then MaxCTO and
 			// MaxDTO. After those come optional keywords in any order.

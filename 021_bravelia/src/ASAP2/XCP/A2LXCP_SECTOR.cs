@@ -89,7 +89,7 @@ namespace bravelia.ASAP2.XCP
         /// Seven tokens are read strictly by position: name, number, address, length, clear
         /// sequence, program sequence, method.
         /// </summary>
-        internal override bool readNameAddrPairs(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int pP = startIndex;
             NameLong = parameterList[pP++];

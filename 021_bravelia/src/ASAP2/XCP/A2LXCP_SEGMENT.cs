@@ -118,7 +118,7 @@ namespace bravelia.ASAP2.XCP
 		/// </summary>
 		/// <param name="parameterList"></param>
 		/// <param name="startIndex"></param>
-		internal override bool sr2nn0tCsef(A2LParser parser, ref List<string> parameterList, int startIndex)
+		internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
 		{
 			// The first five parameters are positional. PGM_VERIFY and DEFAULT_PAGE_NUMBER may
 			// follow in any order.

@@ -24,7 +24,7 @@ namespace bravelia.ASAP2.XCP
         [Category("Data")]
         public XCP_NATIVE_TIMESTAMP_SIZE Size { get; set; }
 
-        internal override bool _BuildNode(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int paramIdx = startIndex;
             // Takes three parameters in order: ticks, a prefixed resolution token and a prefixed

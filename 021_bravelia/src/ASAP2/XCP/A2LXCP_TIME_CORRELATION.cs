@@ -38,7 +38,7 @@ namespace bravelia.ASAP2.XCP
 		/// </summary>
 		/// <param name="parameterList"></param>
 		/// <param name="startIndex"></param>
-		internal override bool sr2nn0tCsef(A2LParser parser, ref List<string> parameterList, int startIndex)
+		internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
 		{
 			int i = startIndex;
 			// Only DAQ_TIMESTAMPS_RELATE_TO is recognised. Other tokens are skipped, and the last

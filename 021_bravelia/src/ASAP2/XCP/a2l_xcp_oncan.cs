@@ -253,7 +253,7 @@ namespace bravelia.ASAP2.XCP
         /// The first token is the version. After that, keywords may come in any order, and each
         /// value keyword takes the next token as its value.
         /// </summary>
-        internal override bool readNameAddrPairs(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int pP = startIndex;
             this.Version = (ushort)parameterList[pP++].parse2IntVal();
@@ -405,7 +405,7 @@ namespace bravelia.ASAP2.XCP
         /// The first token is the DAQ list number. VARIABLE takes no value, while FIXED is followed
         /// by its CAN identifier.
         /// </summary>
-        internal override bool readNameAddrPairs(A2LParser parser, ref List<string> parameterList, int startIndex)
+        internal override bool parseInternal(A2LParser parser, ref List<string> parameterList, int startIndex)
         {
             int pP = startIndex;
             this.DAQNo = (ushort)parameterList[pP++].parse2IntVal();

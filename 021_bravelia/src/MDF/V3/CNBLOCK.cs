@@ -3,7 +3,6 @@ using System.ComponentModel;
 using System.Collections.Generic;
 using System.IO;
 using bravelia.Helpers;
-using bravelia.ASAP2.Helpers;
 
 namespace bravelia.MDF.V3
 {

@@ -4,7 +4,6 @@ using System.ComponentModel;
 using System.IO;
 using bravelia.ASAP2;
 using bravelia.Helpers;
-using bravelia.ASAP2.Helpers;
 using bravelia.MDF.V3;
 using bravelia.MDF.V4;
 

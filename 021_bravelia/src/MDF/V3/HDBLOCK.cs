@@ -8,7 +8,6 @@ namespace bravelia.MDF.V3
  using System.Text;
  using bravelia.ASAP2.Properties;
  using bravelia.Helpers;
-using bravelia.ASAP2.Helpers;
  public sealed class HDBLOCK : BLOCKBASE, IHDBLOCK, IDisposable
  {
   #region Fields

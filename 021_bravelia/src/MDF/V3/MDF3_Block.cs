@@ -5,7 +5,6 @@ using System.ComponentModel.Design;
 using System.IO;
 using System.Text;
 using bravelia.Helpers;
-using bravelia.ASAP2.Helpers;
 using static bravelia.Helpers.Tools;
 
 namespace bravelia.MDF.V3 {

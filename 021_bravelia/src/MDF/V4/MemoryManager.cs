@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.IO.Compression;
+using bravelia.Helpers;
 
 namespace bravelia.MDF.V4
 {
@@ -137,21 +138,6 @@ namespace bravelia.MDF.V4
         internal static readonly DateTime OriginTime = MDFHelper.EpochDateTime;
     }
 
-    public struct sRange
-    {
-        public double Min;
-        public double Max;
-    }
-
-    /// <summary>
-    /// The conversion y = (a x² + b x + c) / (d x² + e x + f) that turns a physical value into the
-    /// stored one; a linear conversion p = P1 + P2 r is kept in the same form.
-    /// </summary>
-    public sealed class RationalCoeffs
-    {
-        internal double a, b, c, d, e, f;
-    }
-
     internal static class CoeffsHelper
     {
         internal static double[] readParams(BinaryReader br, int count, out RationalCoeffs coeffs)
@@ -165,18 +151,16 @@ namespace bravelia.MDF.V4
         internal static RationalCoeffs getCoeffs(double[] p)
         {
             if (p == null) return null;
-            if (p.Length == 2) return new RationalCoeffs { b = 1, c = -p[0], f = p[1] };
-            return new RationalCoeffs { a = p[0], b = p[1], c = p[2], d = p[3], e = p[4], f = p[5] };
+            return p.Length == 2 ? new RationalCoeffs(0, 1, -p[0], 0, 0, p[1]) : new RationalCoeffs(p[0], p[1], p[2], p[3], p[4], p[5]);
         }
 
         /// <summary>
-        /// inversed: the formula itself; else its inverse, solved where it is linear (a = d = 0).
+        /// inversed: the formula itself; else its inverse.
         /// </summary>
         internal static double calcValue(double x, RationalCoeffs k, bool inversed)
         {
             if (k == null) return x;
-            if (inversed) return (k.a * x * x + k.b * x + k.c) / (k.d * x * x + k.e * x + k.f);
-            return (k.c - k.f * x) / (k.e * x - k.b);
+            return inversed ? k.toRaw(x) : k.toPhysical(x);
         }
     }
 

@@ -1,6 +1,6 @@
 using System.ComponentModel;
 
-namespace bravelia.ASAP2.Helpers {
+namespace bravelia.Helpers {
 
     /// <summary>
     /// Byte order of ASAP2 objects and MDF files (ASAP2 BYTE_ORDER: MSB_LAST = Intel, MSB_FIRST = Motorola).
