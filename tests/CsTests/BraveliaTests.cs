@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Runtime.InteropServices;
 using System.Text;
+using bravelia.ASAP2;
 using bravelia.MDF;
 using bravelia.Helpers;
 using Xunit;
@@ -135,5 +136,66 @@ public class BraveliaTests
         Encoding.ASCII.GetBytes("XYZ").CopyTo(bytes, 0);
         File.WriteAllBytes(file, bytes);
         Assert.Throws<InvalidDataException>(() => MDFReader.open(file, null));
+    }
+
+    // An A2L file with a MEASUREMENT and a CHARACTERISTIC on a linear conversion (phys = 0.5 raw + 10).
+    static string MakeA2l(string measurementLine)
+    {
+        string file = Path.Combine(Path.GetTempPath(), "bravelia_" + Guid.NewGuid().ToString("N") + ".a2l");
+        File.WriteAllText(file, string.Join("\n",
+            "ASAP2_VERSION 1 60",
+            "/begin PROJECT Engine \"Test project\"",
+            "  /begin MODULE ECU \"Engine ECU\"",
+            "    /begin MOD_PAR \"\" /end MOD_PAR",
+            "    /begin MOD_COMMON \"\" BYTE_ORDER MSB_LAST ALIGNMENT_BYTE 1 ALIGNMENT_WORD 2 /end MOD_COMMON",
+            "    /begin COMPU_METHOD CM_RPM \"\" LINEAR \"%6.1\" \"rpm\" COEFFS_LINEAR 0.5 10 /end COMPU_METHOD",
+            "    /begin RECORD_LAYOUT RL_UWORD FNC_VALUES 1 UWORD COLUMN_DIR DIRECT /end RECORD_LAYOUT",
+            measurementLine,
+            "    /begin CHARACTERISTIC IdleTarget \"Idle speed target\" VALUE 0x8000 RL_UWORD 0 CM_RPM 500 1500 /end CHARACTERISTIC",
+            "  /end MODULE",
+            "/end PROJECT"));
+        return file;
+    }
+
+    [Fact]
+    public void A2lMeasurementAndCharacteristicAreParsed()
+    {
+        string file = MakeA2l("    /begin MEASUREMENT EngineSpeed \"Engine speed\" UWORD CM_RPM 0 0 0 8000 ECU_ADDRESS 0x4000 /end MEASUREMENT");
+        var messages = new List<string>();
+        using (var parser = new A2LParser())
+        {
+            parser.ParserMessage += (s, e) => messages.Add(e.ToString());
+            Assert.True(parser.parse(file), string.Join("\n", messages));
+            Assert.Equal(0, parser.CountErrors);
+
+            A2LMEASUREMENT speed = parser.Project.MeasDict["EngineSpeed"];
+            Assert.Equal(DATA_TYPE.UWORD, speed.DataType);
+            Assert.Equal(0x4000u, speed.Address);
+            Assert.Equal(60.0, speed.RefCompuMethod.ToPhysical(100), 6);
+            Assert.Equal(100.0, speed.RefCompuMethod.ToRaw(DATA_TYPE.UWORD, 60), 6);
+
+            A2LRECORD_LAYOUT_REF idle = parser.Project.CharDict["IdleTarget"];
+            Assert.IsType<A2LCHARACTERISTIC>(idle);
+            Assert.Equal(0x8000u, idle.Address);
+            Assert.Equal(2, idle.getSize());
+            Assert.Equal(1500.0, idle.UpperLimit);
+            Assert.Equal("rpm", idle.RefCompuMethod.Unit);
+        }
+    }
+
+    [Fact]
+    public void A2lSyntaxErrorIsReportedWithItsLine()
+    {
+        // Line 8 has a word where the resolution (a number) belongs.
+        string file = MakeA2l("    /begin MEASUREMENT EngineSpeed \"Engine speed\" UWORD CM_RPM zero 0 0 8000 /end MEASUREMENT");
+        var errors = new List<ParserEventArgs>();
+        using (var parser = new A2LParser())
+        {
+            parser.ParserMessage += (s, e) => { if (e.Type == bravelia.Helpers.MessageType.Error) errors.Add(e); };
+            parser.parse(file);
+            Assert.Equal(1, parser.CountErrors);
+            Assert.Equal("EngineSpeed", errors[0].Node.Name);
+            Assert.Equal(8, errors[0].Node.StartLine + 1);
+        }
     }
 }
