@@ -338,7 +338,7 @@ namespace VelriNex
                             }
                             else
                             {
-                                if (action == "VALUES")
+                                if (action == "VALUES" || action == "MAINDATA")
                                 {
                                     xvalues = new double[System.Convert.ToInt32(info.numOfSamples - 1) + 1 - 1 + 1];
                                     Marshal.Copy(info.arrayOfSamples, xvalues, 0, Convert.ToInt32(info.numOfSamples));
