@@ -42,10 +42,10 @@ public class BraveliaTests
         }
     }
 
-    static void Records(BinaryWriter w, long pos)
+    static void Records(BinaryWriter w, long pos, int first = 0, int count = 3)
     {
         w.BaseStream.Position = pos;
-        for (int i = 0; i < Times.Length; i++) { w.Write(Times[i]); w.Write(Raw[i]); }
+        for (int i = first; i < first + count; i++) { w.Write(Times[i]); w.Write(Raw[i]); }
     }
 
     // MDF 3.30: a time channel (double) and "speed" (uint16 at byte 8, phys = 10 + 0.5 raw, rpm).
@@ -66,8 +66,8 @@ public class BraveliaTests
         return file;
     }
 
-    // MDF 4.10 with the same channels, the data in one DT block.
-    static string MakeMdf4()
+    // MDF 4.10 with the same channels, the data in one DT block, or split over a chain of two DL blocks.
+    static string MakeMdf4(bool chained)
     {
         string file = Path.Combine(Path.GetTempPath(), "bravelia_" + Guid.NewGuid().ToString("N") + ".mf4");
         using (var w = new BinaryWriter(File.Create(file)))
@@ -82,18 +82,31 @@ public class BraveliaTests
             Put(w, 800, "##TX", 0u, 32L, 0L, Text("time", 8));
             Put(w, 832, "##TX", 0u, 32L, 0L, Text("speed", 8));
             Put(w, 864, "##TX", 0u, 32L, 0L, Text("rpm", 8));
-            Put(w, 1000, "##DT", 0u, 24L + 10 * Times.Length, 0L);
-            Records(w, 1024);
+            if (chained)
+            {
+                Put(w, 1000, "##DL", 0u, 56L, 2L, 1104L, 1056L, (byte)0, new byte[3], 1u, 0UL);
+                Put(w, 1056, "##DT", 0u, 44L, 0L);
+                Records(w, 1080, 0, 2);
+                Put(w, 1104, "##DL", 0u, 56L, 2L, 0L, 1160L, (byte)0, new byte[3], 1u, 0UL);
+                Put(w, 1160, "##DT", 0u, 34L, 0L);
+                Records(w, 1184, 2, 1);
+            }
+            else
+            {
+                Put(w, 1000, "##DT", 0u, 24L + 10 * Times.Length, 0L);
+                Records(w, 1024);
+            }
         }
         return file;
     }
 
     [Theory]
-    [InlineData(3)]
-    [InlineData(4)]
-    public void MdfLogReadsBackChannelValuesAndTimes(int version)
+    [InlineData(3, false)]
+    [InlineData(4, false)]
+    [InlineData(4, true)]
+    public void MdfLogReadsBackChannelValuesAndTimes(int version, bool chained)
     {
-        string file = version == 3 ? MakeMdf3() : MakeMdf4();
+        string file = version == 3 ? MakeMdf3() : MakeMdf4(chained);
         using (MDFReader mdf = MDFReader.open(file, null))
         {
             Assert.Equal(version == 3 ? MDFType.MDF3 : MDFType.MDF4, mdf.ID.Type);

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.IO;
 using System.IO.Compression;
+using System.Linq;
 using System.Windows.Forms;
 
 namespace bravelia.MDF.V4
@@ -141,17 +142,33 @@ namespace bravelia.MDF.V4
                 }
                 else if (blockType == DL) // e.g. asamMDF collection_2011_009_ABE_Recording_Datafile_021.mdf
                 {
-                    return ((DLBLOCKV4)Blocks[0]).getReader(offset, out masSize);
+                    return getReader(Blocks.Cast<DLBLOCKV4>(), offset, out masSize);
                 }
                 else if (blockType == HL) // e.g. matlab
                 {
-                    return ((HLBLOCKV4)Blocks[0]).DLBlocks[0].getReader(offset, out masSize);
+                    return getReader(((HLBLOCKV4)Blocks[0]).DLBlocks, offset, out masSize);
                 }
                 else // unknown
                 {
                     throw new NotSupportedException(blockType);
                 }
             }
+        }
+
+        /// <summary>
+        /// The data goes on through every DL block of a chain, one after the other.
+        /// </summary>
+        private static BinaryReader getReader(IEnumerable<DLBLOCKV4> chain, long offset, out long masSize)
+        {
+            masSize = 0;
+            foreach (DLBLOCKV4 dl in chain)
+            {
+                BinaryReader reader = dl.getReader(offset, out masSize);
+                if (reader != null)
+                    return reader;
+                offset -= dl.DataBlocks.OfType<DTBLOCKV4>().Sum(dt => dt.Size);
+            }
+            return null;
         }
 
         void IDataContainer.readData(long offset, byte[] buffer)
