@@ -211,4 +211,26 @@ public class BraveliaTests
             Assert.Equal(8, errors[0].Node.StartLine + 1);
         }
     }
+
+    [Fact]
+    public void A2lFormulaConversionIsCompiledWithItsSystemConstant()
+    {
+        string file = Path.Combine(Path.GetTempPath(), "bravelia_" + Guid.NewGuid().ToString("N") + ".a2l");
+        File.WriteAllText(file, string.Join("\n",
+            "/begin PROJECT P \"\" /begin MODULE M \"\"",
+            "  /begin MOD_PAR \"\" SYSTEM_CONSTANT \"Gain\" \"2.5\" /end MOD_PAR",
+            "  /begin COMPU_METHOD CMF \"\" FORM \"%6.2\" \"V\"",
+            "    /begin FORMULA \"sqrt(X1)*$(Gain)\" FORMULA_INV \"X1*X1/($(Gain)*$(Gain))\" /end FORMULA",
+            "  /end COMPU_METHOD",
+            "  /begin MEASUREMENT M1 \"\" UWORD CMF 0 0 0 100 ECU_ADDRESS 0x100 /end MEASUREMENT",
+            "/end MODULE /end PROJECT"));
+        using (var parser = new A2LParser())
+        {
+            Assert.True(parser.parse(file));
+            Assert.Equal(0, parser.CountErrors);
+            A2LCOMPU_METHOD form = parser.Project.MeasDict["M1"].RefCompuMethod;
+            Assert.Equal(10.0, form.ToPhysical(16), 6);
+            Assert.Equal(16.0, form.ToRaw(DATA_TYPE.UWORD, 10), 6);
+        }
+    }
 }

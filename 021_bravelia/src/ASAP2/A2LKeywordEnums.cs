@@ -1,5 +1,6 @@
-// ASAP2 keyword sets of the parser (A2L keywords and the IF_DATA protocol keywords), with
-// the members the library reads; parse2Enum matches the keyword text to the member name.
+// ASAP2 keyword sets of the parser (A2L keywords and the IF_DATA protocol keywords): the members
+// the library names, and for the common XCP keywords their standard values; parse2Enum matches
+// the keyword text (less the prefix the caller cuts off) to the member name.
 
 namespace bravelia.ASAP2 {
     public enum ALIGNMENT_TYPE {
@@ -144,6 +145,9 @@ namespace bravelia.ASAP2.XCP {
         INTERLEAVED = 8,
     }
     public enum XCP_ADDRESS_EXT {
+        FREE,
+        ODT,
+        DAQ,
     }
     public enum XCP_ADDRESS_MODE {
         NotSet,
@@ -165,13 +169,18 @@ namespace bravelia.ASAP2.XCP {
     [System.Flags]
     public enum XCP_DAQ_LIST_TYPE {
         DAQ = 1,
-        DAQ_STIM = 2,
+        STIM = 2,
+        DAQ_STIM = 3,
     }
-    [System.Flags]
     public enum XCP_DAQ_MODE {
+        STATIC = 0,
         DYNAMIC = 1,
     }
     public enum XCP_ECU_ACCESS {
+        NOT_ALLOWED,
+        WITHOUT_XCP_ONLY,
+        WITH_XCP_ONLY,
+        DONT_CARE,
     }
     public enum XCP_ENDPOINT {
         NotSet,
@@ -198,11 +207,23 @@ namespace bravelia.ASAP2.XCP {
     }
     public enum XCP_ODT_ENTRY_SIZE {
         BYTE,
+        WORD,
+        DWORD,
+        DLONG,
     }
     public enum XCP_OPTIMISATION_TYPE {
+        DEFAULT,
+        ODT_TYPE_16,
+        ODT_TYPE_32,
+        ODT_TYPE_64,
+        ODT_TYPE_ALIGNMENT,
+        MAX_ENTRY_SIZE,
     }
     public enum XCP_OVERLOAD_IND {
         NotSet,
+        PID,
+        EVENT,
+        INDICATION,
     }
     public enum XCP_PACKET_ALIGMENT {
         NotSet,
@@ -215,6 +236,10 @@ namespace bravelia.ASAP2.XCP {
         FUNCTIONAL = 2,
     }
     public enum XCP_READ_WRITE_ACCESS {
+        NOT_ALLOWED,
+        WITHOUT_ECU_ONLY,
+        WITH_ECU_ONLY,
+        DONT_CARE,
     }
     public enum XCP_RESOURCE_STATE {
         NOT_ACTIVE,
@@ -225,8 +250,25 @@ namespace bravelia.ASAP2.XCP {
         NotSet,
     }
     public enum XCP_TIMESTAMP_RESOLUTION {
+        _1NS,
+        _10NS,
+        _100NS,
+        _1US,
+        _10US,
+        _100US,
+        _1MS,
+        _10MS,
+        _100MS,
+        _1S,
+        _1PS,
+        _10PS,
+        _100PS,
     }
     public enum XCP_TIMESTAMP_SIZE {
+        NotSet = 0,
+        BYTE = 1,
+        WORD = 2,
+        DWORD = 4,
     }
     public enum XCP_TRANSCEIVER_DELAY_COMPENSATION {
         NotSet,
