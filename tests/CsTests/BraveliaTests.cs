@@ -233,4 +233,47 @@ public class BraveliaTests
             Assert.Equal(16.0, form.ToRaw(DATA_TYPE.UWORD, 10), 6);
         }
     }
+
+    // MDF 4 with two channel groups in one data group told apart by a 1-byte record id (unsorted),
+    // the records zipped in a DZ block.
+    [Fact]
+    public void UnsortedZippedMdf4LogIsSplitByRecordId()
+    {
+        var records = new MemoryStream();
+        var r = new BinaryWriter(records);
+        r.Write((byte)1); r.Write(0.0); r.Write((ushort)100);
+        r.Write((byte)2); r.Write(0.05); r.Write((sbyte)-5);
+        r.Write((byte)1); r.Write(0.1); r.Write((ushort)200);
+        r.Write((byte)2); r.Write(0.15); r.Write((sbyte)7);
+        var zipped = new MemoryStream();
+        zipped.WriteByte(0x78); zipped.WriteByte(0x9C);
+        using (var deflate = new System.IO.Compression.DeflateStream(zipped, System.IO.Compression.CompressionMode.Compress, true))
+            deflate.Write(records.ToArray(), 0, (int)records.Length);
+
+        string file = Path.Combine(Path.GetTempPath(), "bravelia_" + Guid.NewGuid().ToString("N") + ".mf4");
+        using (var w = new BinaryWriter(File.Create(file)))
+        {
+            Put(w, 0, "MDF     ", "4.10    ", "TEST    ", 0u, (ushort)410, new byte[34]);
+            Put(w, 64, "##HD", 0u, 104L, 6L, 168L, 0L, 0L, 0L, 0L, 0L, 0UL, (short)0, (short)0, (byte)0, (byte)0, (byte)0, (byte)0, 0.0, 0.0);
+            Put(w, 168, "##DG", 0u, 64L, 4L, 0L, 232L, 1500L, 0L, (byte)1, new byte[7]);
+            Put(w, 232, "##CG", 0u, 104L, 6L, 1000L, 336L, 0L, 0L, 0L, 0L, 1UL, 2UL, (ushort)0, (ushort)0, 0u, 10u, 0u);
+            Put(w, 336, "##CN", 0u, 160L, 8L, 496L, 0L, 800L, 0L, 0L, 0L, 0L, 0L, (byte)2, (byte)1, (byte)4, (byte)0, 0u, 64u, 0u, 0u, (byte)0, (byte)0, (ushort)0, new byte[48]);
+            Put(w, 496, "##CN", 0u, 160L, 8L, 0L, 0L, 832L, 0L, 0L, 0L, 0L, 0L, (byte)0, (byte)0, (byte)0, (byte)0, 8u, 16u, 0u, 0u, (byte)0, (byte)0, (ushort)0, new byte[48]);
+            Put(w, 1000, "##CG", 0u, 104L, 6L, 0L, 1104L, 0L, 0L, 0L, 0L, 2UL, 2UL, (ushort)0, (ushort)0, 0u, 9u, 0u);
+            Put(w, 1104, "##CN", 0u, 160L, 8L, 1264L, 0L, 800L, 0L, 0L, 0L, 0L, 0L, (byte)2, (byte)1, (byte)4, (byte)0, 0u, 64u, 0u, 0u, (byte)0, (byte)0, (ushort)0, new byte[48]);
+            Put(w, 1264, "##CN", 0u, 160L, 8L, 0L, 0L, 864L, 0L, 0L, 0L, 0L, 0L, (byte)0, (byte)0, (byte)2, (byte)0, 8u, 8u, 0u, 0u, (byte)0, (byte)0, (ushort)0, new byte[48]);
+            Put(w, 800, "##TX", 0u, 32L, 0L, Text("time", 8));
+            Put(w, 832, "##TX", 0u, 32L, 0L, Text("speed", 8));
+            Put(w, 864, "##TX", 0u, 32L, 0L, Text("temp", 8));
+            Put(w, 1500, "##DZ", 0u, 48L + zipped.Length, 0L, "DT", (byte)0, (byte)0, 0u, records.Length, zipped.Length, zipped.ToArray());
+        }
+        using (MDFReader mdf = MDFReader.open(file, null))
+        {
+            ICNBLOCK temp = mdf.OpenChannels.Find(c => c.Name == "temp");
+            Assert.True(mdf.getRawData(0, 1, temp, out IList<RawDataRecord> raw, out _));
+            Assert.Equal(new[] { 0.05, 0.15 }, new[] { raw[0].Timestamp, raw[1].Timestamp });
+            Assert.Equal(new[] { -5.0, 7.0 }, new[] { MDFReader.getValue(temp, raw[0].Data, ValueObjectFormat.PhyValues), MDFReader.getValue(temp, raw[1].Data, ValueObjectFormat.PhyValues) });
+            Assert.Equal(0.15, mdf.getLength(), 6);
+        }
+    }
 }

@@ -176,7 +176,7 @@ namespace bravelia.MDF.V4
                 while (size > totalRead)
                 {
                     UInt64 id = 0;
-                    long idStart = mBr.BaseStream.Position;
+                    long idStart = br.BaseStream.Position;
                     switch (recIdSize)
                     {
                         case 1:
@@ -214,7 +214,7 @@ namespace bravelia.MDF.V4
                     {
                         long recSize = exp.cgBlock.getRecordSize();
                         // Rewinds to the id so that move copies the whole record, id included.
-                        mBr.BaseStream.Position = idStart;
+                        br.BaseStream.Position = idStart;
                         if (!exp.move(br, recSize)) break;
                         totalRead += recSize;
                     }
