@@ -1,5 +1,5 @@
 // ASAP2 keyword sets of the parser (A2L keywords and the IF_DATA protocol keywords): the members
-// the library names, and for the common XCP keywords their standard values; parse2Enum matches
+// the library names, and for the common XCP and CCP keywords their standard values; parse2Enum matches
 // the keyword text (less the prefix the caller cuts off) to the member name.
 
 namespace bravelia.ASAP2 {
@@ -66,14 +66,35 @@ namespace bravelia.ASAP2 {
 namespace bravelia.ASAP2.CCP {
     public enum CCP_ADDRESS_MODE {
         NotSet,
+        DAQ,
+        ODT,
     }
     public enum CCP_CHECKSUM_CALC_TYPE {
         NotSet,
     }
     public enum CCP_DAQ_MODE {
         NotSet,
+        ALTERNATING,
+        BURST,
     }
     public enum CCP_SCALING_UNIT {
+        _1US = 0,
+        _10US = 1,
+        _100US = 2,
+        _1MS = 3,
+        _10MS = 4,
+        _100MS = 5,
+        _1S = 6,
+        _10S = 7,
+        _1MIN = 8,
+        _1H = 9,
+        _1D = 10,
+        ANGULAR_DEGREE = 100,
+        REVOLUTION = 101,
+        CYCLE = 102,
+        CYLINDER_SEGMENT = 103,
+        FRAME_AVAILABLE = 104,
+        ALWAYS = 105,
     }
 }
 
