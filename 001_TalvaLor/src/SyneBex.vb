@@ -4257,4 +4257,11 @@ Download_From_ECU_Memory_bytes_error:
 
     End Function
 
+    ''' <summary>
+    ''' The IEEE float of NByte bytes (4 or 8) in the 1-based Buffer, read as GeneralReadDataFromBuffer reads integers.
+    ''' </summary>
+    Public Function GeneralReadFloatDataFromBuffer(Buffer() As Byte, NByte As Integer, LSBMSB As Boolean, ByRef OkValue As Boolean) As Double
+        Return MathModule.GeneralReadFloatDataFromBuffer(Buffer.Skip(1).ToArray(), NByte, LSBMSB, OkValue)
+    End Function
+
 End Class

@@ -5,6 +5,7 @@ using System.Linq;
 using TalvaLor; using DorroLio;
 
 using CalneZa;
+using EvneZa = CalneZa.EvneZa;
 
 
 namespace Asap3ClassLibrary
@@ -102,7 +103,7 @@ namespace Asap3ClassLibrary
                         // and sign before the two-stage gain/offset scaling.
                         UInt64Tondouble = (double)EvneZa.ForcePositive((double)UI64Value, myAsap3Channel.Size, myAsap3Channel.IsSigned);
 
-                        value = (float)EvneZa.Bintoing_X(UInt64Tondouble, myAsap3Channel.Gain1, myAsap3Channel.Offset1, myAsap3Channel.Gain2, myAsap3Channel.Offset2, myAsap3Channel.Size, myAsap3Channel.IsSigned);
+                        value = (float)EvneZa.Bintoing_X((ulong)UInt64Tondouble, myAsap3Channel.Gain1, myAsap3Channel.Offset1, myAsap3Channel.Gain2, myAsap3Channel.Offset2, myAsap3Channel.Size, myAsap3Channel.IsSigned);
                     }
 
                     minimumvalue = myAsap3Channel.MinimunValue;
@@ -262,8 +263,8 @@ namespace Asap3ClassLibrary
             {
                 DevToReadFromType TempStruct = default(DevToReadFromType);
 
-                TempStruct.cpversion = ECTCommObj.DevIDVAR[Devicename].CpVersion;
-                TempStruct.AppAnswerBaseCANId = ECTCommObj.DevIDVAR[Devicename].AnswerBaseCANId_Application;
+                TempStruct.cpversion = (byte)ECTCommObj.DevIDVAR[Devicename].CpVersion;
+                TempStruct.AppAnswerBaseCANId = (int)ECTCommObj.DevIDVAR[Devicename].AnswerBaseCANId_Application;
 
                 DevToReadFrom.Add(Devicename, TempStruct);
             }
@@ -388,7 +389,7 @@ namespace Asap3ClassLibrary
 
                             UInt64Tondouble = (double)EvneZa.ForcePositive((double)UI64Value, TempAsap3Channel.Size, TempAsap3Channel.IsSigned);
 
-                            tempRetVal = (float)EvneZa.Bintoing_X(UInt64Tondouble, TempAsap3Channel.Gain1, TempAsap3Channel.Offset1, TempAsap3Channel.Gain2, TempAsap3Channel.Offset2, TempAsap3Channel.Size, TempAsap3Channel.IsSigned);
+                            tempRetVal = (float)EvneZa.Bintoing_X((ulong)UInt64Tondouble, TempAsap3Channel.Gain1, TempAsap3Channel.Offset1, TempAsap3Channel.Gain2, TempAsap3Channel.Offset2, TempAsap3Channel.Size, TempAsap3Channel.IsSigned);
 
                             AsapChannelType myVar = LoopReadingAsapChannels[Count];
                             myVar.value = tempRetVal;

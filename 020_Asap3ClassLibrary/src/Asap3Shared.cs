@@ -4,7 +4,7 @@ using System.Text;
 using System.IO.Ports;
 using CalneZa;
 using TalvaLor; using DorroLio;
-using Signals;
+using ChannelData;
 
 namespace Asap3ClassLibrary
 {
@@ -78,7 +78,7 @@ namespace Asap3ClassLibrary
         public const Int16 EXIT_COMMAND = 50;
 
 
-        private static List<SignalRecord> mapRegistry;
+        private static List<ChannelRecord> mapRegistry;
         private static Int16 lastMapIndex = 0;
         public static transport ASAP3CommunicationMode = transport.UNDEFINED;
         private static String serverName = "";
@@ -225,7 +225,7 @@ namespace Asap3ClassLibrary
             // Slot 0 of emulatorLuns is a placeholder, so real emulators start at LUN 1 and
             // IsValidLUN can compare against Count - 1.
             if (emulatorLuns.Count == 0) { emulatorLuns.Add(new Asap3EmulatorLUN("")); }//il primo emulator lun è quello indicato come NONE
-            if (mapRegistry == null) { mapRegistry = new List<SignalRecord>(); }
+            if (mapRegistry == null) { mapRegistry = new List<ChannelRecord>(); }
             String debugstring = ByteArrayToHexViaStringBuilder(data);
             SuperDebugPrintAndLog("AUSY: " + debugstring, ref loglist);
             // The command word sits at offset 2; anything shorter than 4 bytes is dropped with no
@@ -452,7 +452,7 @@ namespace Asap3ClassLibrary
                         // stops here, the opposite of how SELECT_LOOK_UP_TABLE reads it.
                         if (DeviceForASAP.GetCalibrationVariable(parameter_name, ref calibrationvariable)) { SendAsapErrorMessage(asapcommand, Asap3EFIErrorCode.EFI_ASAP3_DATA_NOT_AVAILABLE, ref loglist); break; }
                         minimum = 0; maximum = 0; relativerepresentation = 0; physicalrepresentation = 0;
-                        bool connessione = DeviceForASAP.ReadChannelValue(indirizzo_lun, parameter_name, ref minimum, ref maximum, ref relativerepresentation, ref physicalrepresentation, ref answerstatus);
+                        bool connessione = DeviceForASAP.ReadChannelValue(indirizzo_lun, parameter_name, ref physicalrepresentation, ref minimum, ref maximum, ref relativerepresentation, ref answerstatus);
                         //Attenzione che l'orario della write va messo anche se non va a buon fine
                         DateTime set_time = System.DateTime.Now;
                         if (answerstatus == Asap3EFIErrorCode.NoError)
@@ -467,9 +467,8 @@ namespace Asap3ClassLibrary
                         {
                             SendAsapErrorMessage(asapcommand, (Asap3EFIErrorCode)answerstatus, ref loglist);
                         }
-                        // The display row is updated whether or not the read succeeded, with the
-                        // minimum as the shown value.
-                        DeviceForASAP.UpdateOrCreateReadChannelGraphicRow(indirizzo_lun, parameter_name, minimum, set_time, connessione);
+                        // The display row is updated whether or not the read succeeded.
+                        DeviceForASAP.UpdateOrCreateReadChannelGraphicRow(indirizzo_lun, parameter_name, physicalrepresentation, set_time, connessione);
                     }
                     break;
 
@@ -834,20 +833,20 @@ namespace Asap3ClassLibrary
         /// </summary>
         public static void ClearAllData()
         {
-            emulatorLuns = new List<Asap3EmulatorLUN>(); ausyName = ""; mapRegistry = new List<SignalRecord>(); lastMapIndex = 0; LoopReadingAsapChannels.Clear(); WriteAsapChannels.Clear(); LoopReadingAsapCalibrationItems.Clear(); WriteAsapCalibrationItems.Clear();
+            emulatorLuns = new List<Asap3EmulatorLUN>(); ausyName = ""; mapRegistry = new List<ChannelRecord>(); lastMapIndex = 0; LoopReadingAsapChannels.Clear(); WriteAsapChannels.Clear(); LoopReadingAsapCalibrationItems.Clear(); WriteAsapCalibrationItems.Clear();
         }
 
         /// <summary>
-        /// Map indices start at 1; names are trimmed before lookup so padded names match. Level
-        /// holds the index, Channel the LUN and Label the name.
+        /// Map indices start at 1; names are trimmed before lookup so padded names match. Priority
+        /// holds the index, Code the LUN and Label the name.
         /// </summary>
         private static Int16 GetOrCreateMapIndex(Int16 emulator_lun, String variablename)
         {
             variablename = variablename.Trim();
             Int16 answer;
-            foreach (SignalRecord existingmap in mapRegistry) { if (existingmap.Channel == emulator_lun && existingmap.Label == variablename) { return existingmap.Level; } }
+            foreach (ChannelRecord existingmap in mapRegistry) { if (existingmap.Code == emulator_lun && existingmap.Label == variablename) { return existingmap.Priority; } }
             answer = lastMapIndex = (Int16)(lastMapIndex + 1);
-            mapRegistry.Add(new SignalRecord(emulator_lun, variablename, answer));
+            mapRegistry.Add(new ChannelRecord(emulator_lun, variablename, answer));
             return answer;
         }
 
@@ -857,11 +856,11 @@ namespace Asap3ClassLibrary
         /// </summary>
         public static bool GetMapVariableCoordinates(Int16 mapnumber, ref Int16 emulatorLun, ref String variableName)
         {
-            foreach (SignalRecord map in mapRegistry)
+            foreach (ChannelRecord map in mapRegistry)
             {
-                if (map.Level == mapnumber)
+                if (map.Priority == mapnumber)
                 {
-                    emulatorLun = map.Channel;
+                    emulatorLun = map.Code;
                     variableName = map.Label;
                     return true;
                 }
@@ -1022,7 +1021,8 @@ namespace Asap3ClassLibrary
         {
             UNDEFINED = -1,
             RS232 = 0,
-            TCPIP = 1
+            TCPIP = 1,
+            SYSTEMCALL = 2
         }
     }
 }

@@ -52,7 +52,7 @@ Public Class Asap3MainForm
                         ' RYWZSGJcCV is read again because ri7ZnxIV85 can change it. lDjfsUIjaZ
                         ' runs only when the line came up during that call.
                         If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV Then
-                            Lu4Z7IfqwyjSY5gVwlD.Cob2y3f4aw849PuX1tD.lDjfsUIjaZ(False)
+                            av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.LoadDevices(False)
                         End If
                     Else
                         av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.iOHZUdf7kk = 0
@@ -84,9 +84,9 @@ Public Class Asap3MainForm
 
                 ' The device ID is read again on every pass, so the button text follows a changed
                 ' value.
-                Dim innerDeviceID As String = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.OTrZeMMlfZ.LeggiDeviceBaseDaRegistro_WITHMultiDeviceID().Trim.ToUpper
+                Dim innerDeviceID As String = DeviceSession.AppContext.SharedData.LeggiDeviceBaseDaRegistro_WITHMultiDeviceID().Trim.ToUpper
 
-                StartWithCurrentDeviceButton.Text = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.TbnfzgnuJR("Asap3MainForm", "BUTTON_START", Nothing) & " " & innerDeviceID
+                StartWithCurrentDeviceButton.Text = DeviceSession.AppContext.Lng("Asap3MainForm", "BUTTON_START", Nothing) & " " & innerDeviceID
 
                 ' Properties are written only when they differ, so an unchanged state causes no
                 ' repaint on each pass.
@@ -102,7 +102,7 @@ Public Class Asap3MainForm
                     StopButton.Enabled = False
                 End If
 
-                Dim SleepText As String = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.TbnfzgnuJR("frmWinEditor", "ASAP3_DICONNECTEDFROMCOMMUNICATIONSERVER", Nothing)
+                Dim SleepText As String = DeviceSession.AppContext.Lng("frmWinEditor", "ASAP3_DICONNECTEDFROMCOMMUNICATIONSERVER", Nothing)
 
                 If Not ConnectionDetails.Text = SleepText Then
                     ConnectionDetails.Text = SleepText
@@ -111,13 +111,13 @@ Public Class Asap3MainForm
                 ' While RYWZSGJcCV is false, this queues request 1 again, so the next pass through
                 ' the block repeats case 1.
                 av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.iOHZUdf7kk = 1
-            ElseIf w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.XZtkhBn9EL Then
+            ElseIf Asap3ChannelSync.AsapDataSync.IsSessionOpen Then
 
                 MainPanel.Visible = True
 
-                Dim innerDeviceID As String = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.OTrZeMMlfZ.LeggiDeviceBaseDaRegistro_WITHMultiDeviceID().Trim.ToUpper
+                Dim innerDeviceID As String = DeviceSession.AppContext.SharedData.LeggiDeviceBaseDaRegistro_WITHMultiDeviceID().Trim.ToUpper
 
-                StartWithCurrentDeviceButton.Text = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.TbnfzgnuJR("Asap3MainForm", "BUTTON_START", Nothing) & " " & innerDeviceID
+                StartWithCurrentDeviceButton.Text = DeviceSession.AppContext.Lng("Asap3MainForm", "BUTTON_START", Nothing) & " " & innerDeviceID
 
                 If StartWithCurrentDeviceButton.Enabled Then
                     StartWithCurrentDeviceButton.Enabled = False
@@ -133,7 +133,7 @@ Public Class Asap3MainForm
 
                 Dim ConnectionText As String = ""
 
-                If w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.VD7kLLl8k2 Then
+                If Asap3ChannelSync.AsapDataSync.IsReceiving Then
                     Dim ausysystemname As String = ""
 
                     If Asap3Shared.AusyName IsNot Nothing Then
@@ -144,15 +144,15 @@ Public Class Asap3MainForm
                     ' modes show the connected text even with an empty name.
                     If Asap3Shared.ASAP3CommunicationMode = Asap3Shared.Transport.SYSTEMCALL Then
                         If ausysystemname <> "" Then
-                            ConnectionText = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.TbnfzgnuJR("frmWinEditor", "ASAP3_CONNECTED", Nothing) & " " & ausysystemname
+                            ConnectionText = DeviceSession.AppContext.Lng("frmWinEditor", "ASAP3_CONNECTED", Nothing) & " " & ausysystemname
                         Else
                             ConnectionText = ""
                         End If
                     Else
-                        ConnectionText = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.TbnfzgnuJR("frmWinEditor", "ASAP3_CONNECTED", Nothing) & " " & ausysystemname
+                        ConnectionText = DeviceSession.AppContext.Lng("frmWinEditor", "ASAP3_CONNECTED", Nothing) & " " & ausysystemname
                     End If
                 Else
-                    ConnectionText = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.TbnfzgnuJR("frmWinEditor", "ASAP3_WAITINGFORCONNECTION", Nothing)
+                    ConnectionText = DeviceSession.AppContext.Lng("frmWinEditor", "ASAP3_WAITINGFORCONNECTION", Nothing)
                 End If
 
                 If Not ConnectionDetails.Text = ConnectionText Then
@@ -160,9 +160,9 @@ Public Class Asap3MainForm
                 End If
 
             Else
-                Dim innerDeviceID As String = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.OTrZeMMlfZ.LeggiDeviceBaseDaRegistro_WITHMultiDeviceID().Trim.ToUpper
+                Dim innerDeviceID As String = DeviceSession.AppContext.SharedData.LeggiDeviceBaseDaRegistro_WITHMultiDeviceID().Trim.ToUpper
 
-                StartWithCurrentDeviceButton.Text = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.TbnfzgnuJR("Asap3MainForm", "BUTTON_START", Nothing) & " " & innerDeviceID
+                StartWithCurrentDeviceButton.Text = DeviceSession.AppContext.Lng("Asap3MainForm", "BUTTON_START", Nothing) & " " & innerDeviceID
 
                 If Not StartWithCurrentDeviceButton.Enabled Then
                     ' Starting with the current device needs a non-empty device ID.
@@ -180,7 +180,7 @@ Public Class Asap3MainForm
 
                 MainPanel.Visible = False
 
-                Dim SleepText As String = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.TbnfzgnuJR("frmWinEditor", "ASAP3_SLEEPMODE", Nothing)
+                Dim SleepText As String = DeviceSession.AppContext.Lng("frmWinEditor", "ASAP3_SLEEPMODE", Nothing)
 
                 If Not ConnectionDetails.Text = SleepText Then
                     ConnectionDetails.Text = SleepText
@@ -250,9 +250,9 @@ Public Class Asap3MainForm
         End If
 
         ' This check sits outside the throttle, so it is made on every 15 ms tick.
-        If w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.XZtkhBn9EL Then
-            If (My.Computer.Clock.TickCount - av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.cUPZpBst1i) > av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.ynvZZuNdFa Then
-                w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.CO6kyYhcpS() 'close the socket for reopen
+        If Asap3ChannelSync.AsapDataSync.IsSessionOpen Then
+            If (My.Computer.Clock.TickCount - Asap3ChannelSync.AsapDataSync.LastCheckTick) > av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.ynvZZuNdFa Then
+                Asap3ChannelSync.AsapDataSync.CloseAsapClient() 'close the socket for reopen
             End If
         End If
     End Sub
@@ -263,14 +263,14 @@ Public Class Asap3MainForm
     Private Sub SettingsMenu2_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SettingsMenu2.Click
         ' Settings open only while XZtkhBn9EL is false. E0DpsEqegw is read after the dialog
         ' closes, and only 1 shows Panel2.
-        If Not w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.XZtkhBn9EL Then
-            SettingsMenu.ShowDialog()
+        If Not Asap3ChannelSync.AsapDataSync.IsSessionOpen Then
+            FrmSetCom.ShowDialog()
 
 
-            If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.E0DpsEqegw = 1 Then
-                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.k7vZjjpJZM.Panel2Collapsed = False
+            If GlobalVariables.CalibrationEnabled = 1 Then
+                DeviceSession.AppContext.MainSplitContainer.Panel2Collapsed = False
             Else
-                av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.k7vZjjpJZM.Panel2Collapsed = True
+                DeviceSession.AppContext.MainSplitContainer.Panel2Collapsed = True
             End If
 
 
@@ -279,10 +279,10 @@ Public Class Asap3MainForm
 
     Private Sub AboutM_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles AboutM.Click
         ' The previous value of mxHZCJPYc3 is kept and restored once the modal dialog closes.
-        Dim flagdepra As Boolean = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.mxHZCJPYc3
-        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.mxHZCJPYc3 = True
+        Dim flagdepra As Boolean = Globals.SessionState.enableTimer
+        Globals.SessionState.enableTimer = True
         av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.ypyZHFZJUK.ShowDialog()
-        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.mxHZCJPYc3 = flagdepra
+        Globals.SessionState.enableTimer = flagdepra
     End Sub
 
     ''' <summary>
@@ -293,8 +293,8 @@ Public Class Asap3MainForm
         av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.FMtZg3H1PF.Dispose()
         WorkspaceTransfer.WorkspaceSyncModule.ClearWorkspaceFiles()
 
-        If w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.XZtkhBn9EL Then
-            w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.CnQksUgR9u() 'close the udp
+        If Asap3ChannelSync.AsapDataSync.IsSessionOpen Then
+            Asap3ChannelSync.AsapDataSync.StopCommunication() 'close the udp
         End If
 
         If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV Then
@@ -439,13 +439,13 @@ Public Class Asap3MainForm
         av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.YrvZxlshdr = True
         av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.kODZqAcagQ()
 
-        w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.Y7Ek4ap0sk()
+        Asap3ChannelSync.AsapDataSync.OpenMainDevice()
     End Sub
 
     Private Sub StopButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles StopButton.Click
         ' Stop has an effect only while XZtkhBn9EL is set.
-        If w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.XZtkhBn9EL Then
-            w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.CnQksUgR9u()
+        If Asap3ChannelSync.AsapDataSync.IsSessionOpen Then
+            Asap3ChannelSync.AsapDataSync.StopCommunication()
         End If
     End Sub
 
@@ -453,8 +453,8 @@ Public Class Asap3MainForm
         av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.YrvZxlshdr = True
         av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.kODZqAcagQ()
         ' Device selection starts only when RYWZSGJcCV is true and XZtkhBn9EL is false.
-        If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV AndAlso w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.XZtkhBn9EL = False AndAlso (w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.XZtkhBn9EL = False) Then
-            w9hx0rcCYGE1kyPg2E4.RFEWqScDNY56Wi33KKY.moukqPssPc(Me, "", "")
+        If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV AndAlso Asap3ChannelSync.AsapDataSync.IsSessionOpen = False AndAlso (Asap3ChannelSync.AsapDataSync.IsSessionOpen = False) Then
+            Asap3ChannelSync.AsapDataSync.StartSession(Me, "", "")
 
 
         End If

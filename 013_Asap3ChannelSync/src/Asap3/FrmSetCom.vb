@@ -17,7 +17,7 @@ Public Class FrmSetCom
 
     Private Sub Form_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
-        EvneZa.Carico_lingua_form(FormatoLinguaggio, lingua, Me, Me.Name, False) 'carico lingua anche del FORM
+        EvneZa.Carico_lingua_form(DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.LanguageCode, Me, Me.Name, False) 'carico lingua anche del FORM
         ListaCOM_ASAP.Items.Clear()
 
         ' Index 0 is used elsewhere to mean no port. The list is sorted, so this entry has to sort
@@ -86,14 +86,14 @@ Public Class FrmSetCom
         ' TCP is saved as 1 and serial as 0.
         temptipocoan = MathModule.BoolToInt01(tcptypeAsap.Checked)
 
-        dbSharedData.Salva_Settaggi(RemoteDevice, IDDeviceToAlter, CodiceFlussoVB, "ASAP3", "Type", CStr(temptipocoan), False, False)
+        DeviceSession.AppContext.SharedData.Salva_Settaggi(DeviceSession.AppContext.RemoteInterface, IDDeviceToAlter, CodiceFlussoVB, "ASAP3", "Type", CStr(temptipocoan), False, False)
 
 
         If temptipocoan = 0 Then ' com object 
-            Asap3Shared.ASAP3CommunicationMode = Asap3Shared.Transport.Serial
+            Asap3Shared.ASAP3CommunicationMode = Asap3Shared.Transport.RS232
 
         ElseIf temptipocoan = 1 Then
-            Asap3Shared.ASAP3CommunicationMode = Asap3Shared.Transport.TCP
+            Asap3Shared.ASAP3CommunicationMode = Asap3Shared.Transport.TCPIP
 
         End If
 
@@ -110,12 +110,12 @@ Public Class FrmSetCom
         ' Ports outside 1024–49151, including the 0 from empty text, fall back to 22222.
         If TCPPort < 1024 Or TCPPort > 49151 Then TCPPort = 22222
 
-        dbSharedData.Salva_Settaggi(RemoteDevice, IDDeviceToAlter, CodiceFlussoVB, "ASAP3", "Port", CStr(TCPPort), False, False)
+        DeviceSession.AppContext.SharedData.Salva_Settaggi(DeviceSession.AppContext.RemoteInterface, IDDeviceToAlter, CodiceFlussoVB, "ASAP3", "Port", CStr(TCPPort), False, False)
 
         ' Stored as 0/1. The load treats only 1 as checked.
         GlobalVariables.CalibrationEnabled = MathModule.BoolToInt01(CalibrationEnabled.Checked)
 
-        dbSharedData.Salva_Settaggi(RemoteDevice, IDDeviceToAlter, CodiceFlussoVB, "ASAP3", "CalibrationEnabled", GlobalVariables.CalibrationEnabled.ToString.Trim, False, False)
+        DeviceSession.AppContext.SharedData.Salva_Settaggi(DeviceSession.AppContext.RemoteInterface, IDDeviceToAlter, CodiceFlussoVB, "ASAP3", "CalibrationEnabled", GlobalVariables.CalibrationEnabled.ToString.Trim, False, False)
 
 
         Me.Close()
@@ -144,8 +144,8 @@ Public Class FrmSetCom
 
         CheckSerialPorts(SerialPortPresent)
 
-        serialcomtypeAsap.Checked = (Asap3Shared.ASAP3CommunicationMode = Asap3Shared.Transport.Serial)
-        tcptypeAsap.Checked = (Asap3Shared.ASAP3CommunicationMode = Asap3Shared.Transport.TCP)
+        serialcomtypeAsap.Checked = (Asap3Shared.ASAP3CommunicationMode = Asap3Shared.Transport.RS232)
+        tcptypeAsap.Checked = (Asap3Shared.ASAP3CommunicationMode = Asap3Shared.Transport.TCPIP)
 
         TCPPORTASAP.Text = CStr(TCPPort)
 

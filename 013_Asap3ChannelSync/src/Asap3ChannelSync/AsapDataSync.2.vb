@@ -22,10 +22,10 @@ Namespace Asap3ChannelSync
         ''' The bottom half is shown only when CalibrationMode is 1.
         ''' </summary>
         Public Sub BuildLayout()
-            CreateVariableGrid(DeviceSession.AppContext.VariableGrid, True)
-            CreateVariableGrid(DeviceSession.AppContext.SecondaryVariableGrid, False)
-            CreateLunGrid(DeviceSession.AppContext.LunGrid, True)
-            CreateLunGrid(DeviceSession.AppContext.SecondaryLunGrid, False)
+            CreateVariableGrid(DeviceSession.AppContext.GridReadChannels, True)
+            CreateVariableGrid(DeviceSession.AppContext.GridWriteChannels, False)
+            CreateLunGrid(DeviceSession.AppContext.GridReadCalibrations, True)
+            CreateLunGrid(DeviceSession.AppContext.GridWriteCalibrations, False)
 
             DeviceSession.AppContext.LunSplitContainer = New SplitContainer
             DeviceSession.AppContext.LunSplitContainer.Orientation = Orientation.Horizontal
@@ -38,8 +38,8 @@ Namespace Asap3ChannelSync
             ' Anchoring on all sides makes each container follow GridHostPanel when it is resized.
             DeviceSession.AppContext.LunSplitContainer.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
             DeviceSession.AppContext.LunSplitContainer.SplitterDistance = DeviceSession.AppContext.GridHostPanel.Height / 4
-            DeviceSession.AppContext.LunSplitContainer.Panel1.Controls.Add(DeviceSession.AppContext.LunGrid)
-            DeviceSession.AppContext.LunSplitContainer.Panel2.Controls.Add(DeviceSession.AppContext.SecondaryLunGrid)
+            DeviceSession.AppContext.LunSplitContainer.Panel1.Controls.Add(DeviceSession.AppContext.GridReadCalibrations)
+            DeviceSession.AppContext.LunSplitContainer.Panel2.Controls.Add(DeviceSession.AppContext.GridWriteCalibrations)
             DeviceSession.AppContext.LunSplitContainer.Visible = True
 
             DeviceSession.AppContext.VariableSplitContainer = New SplitContainer
@@ -50,8 +50,8 @@ Namespace Asap3ChannelSync
             DeviceSession.AppContext.VariableSplitContainer.Height = DeviceSession.AppContext.GridHostPanel.Height / 2
             DeviceSession.AppContext.VariableSplitContainer.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
             DeviceSession.AppContext.VariableSplitContainer.SplitterDistance = DeviceSession.AppContext.GridHostPanel.Height / 4
-            DeviceSession.AppContext.VariableSplitContainer.Panel1.Controls.Add(DeviceSession.AppContext.VariableGrid)
-            DeviceSession.AppContext.VariableSplitContainer.Panel2.Controls.Add(DeviceSession.AppContext.SecondaryVariableGrid)
+            DeviceSession.AppContext.VariableSplitContainer.Panel1.Controls.Add(DeviceSession.AppContext.GridReadChannels)
+            DeviceSession.AppContext.VariableSplitContainer.Panel2.Controls.Add(DeviceSession.AppContext.GridWriteChannels)
             DeviceSession.AppContext.VariableSplitContainer.Visible = True
 
             DeviceSession.AppContext.MainSplitContainer = New SplitContainer
@@ -64,7 +64,7 @@ Namespace Asap3ChannelSync
             DeviceSession.AppContext.MainSplitContainer.SplitterDistance = DeviceSession.AppContext.GridHostPanel.Height / 2
             DeviceSession.AppContext.MainSplitContainer.Panel1.Controls.Add(DeviceSession.AppContext.VariableSplitContainer)
             DeviceSession.AppContext.MainSplitContainer.Panel2.Controls.Add(DeviceSession.AppContext.LunSplitContainer)
-            If DeviceSession.AppContext.CalibrationMode = 1 Then
+            If GlobalVariables.CalibrationEnabled = 1 Then
                 DeviceSession.AppContext.MainSplitContainer.Panel2Collapsed = False
             Else
                 DeviceSession.AppContext.MainSplitContainer.Panel2Collapsed = True
@@ -129,7 +129,7 @@ Namespace Asap3ChannelSync
             SecondaryLunSlots = New Dictionary(Of String, AsapValueEntry)
             ' The calibration dictionaries exist only when CalibrationMode is 1 and stay Nothing
             ' otherwise. Every Clear or sync of them must keep the same mode check.
-            If DeviceSession.AppContext.CalibrationMode = 1 Then
+            If GlobalVariables.CalibrationEnabled = 1 Then
                 LoopReadCalibrations = New Dictionary(Of String, CalibrationSnapshot)
                 SecondaryChannelSlots = New Dictionary(Of String, CalibrationSnapshot)
             End If
@@ -146,13 +146,13 @@ Namespace Asap3ChannelSync
 
                 SelectDevice(deviceName, description)
 
-                DeviceSetup.DeviceConfigurator.Configure()
+                AppGlobals.LoadSettings()
                 If DeviceIndex Then
                     'Inizio lettura Database
                     Dim Catenamento As Integer = DeviceSession.AppContext.SharedData.GetDevice_MainIndex(Device.fullpath)
                     Dim xReadingDBDataSet As New System.Data.DataSet
                     Dim BackUpChanged, MyError As Boolean
-                    If DeviceSession.AppContext.SharedData.MyReadXML_device_MACRO(My.Forms.Asap3MainForm, DeviceSession.AppContext.RemoteInterface, xReadingDBDataSet, Catenamento, MyError, 0, False, False, 0, 0, True, BackUpChanged, False, False) Then
+                    If DeviceSession.AppContext.SharedData.MyReadXML_device_MACRO(My.Forms.Asap3MainForm, DeviceSession.AppContext.RemoteInterface, AppGlobals.IDDeviceToAlter, xReadingDBDataSet, DeviceSession.AppContext.SharedData.GetDevice_PathAndCompleteName(Catenamento), MyError, 0, False, False, 0, 0, True, BackUpChanged, False, False) Then
                         DevicePassword = DeviceSession.AppContext.CommChannels(0).ECTCommObj.ContenutoCampoGetPassSt(xReadingDBDataSet)
                         CsiData = DeviceSession.AppContext.CommChannels(0).ECTCommObj.ContenutoCampoCsiFromOpenedDatabase(xReadingDBDataSet)
 
@@ -172,7 +172,7 @@ Namespace Asap3ChannelSync
                         ' for the first command.
                         Asap3Shared.SetServerName("ECT", My.Application.Info.Version.ToString)
 
-                        If Asap3Shared.ASAP3CommunicationMode = Asap3Shared.transport.tcp Then
+                        If Asap3Shared.ASAP3CommunicationMode = Asap3Shared.transport.TCPIP Then
                             TcpWorker = New System.ComponentModel.BackgroundWorker
                             AddHandler TcpWorker.DoWork, AddressOf RunTcpListener
                             AddHandler TcpWorker.RunWorkerCompleted, AddressOf OnPrimaryWorkerCompleted
@@ -181,7 +181,7 @@ Namespace Asap3ChannelSync
 
                             TcpWorker.RunWorkerAsync()
 
-                        ElseIf Asap3Shared.ASAP3CommunicationMode = Asap3Shared.transport.serial Then
+                        ElseIf Asap3Shared.ASAP3CommunicationMode = Asap3Shared.transport.RS232 Then
                             SerialWorker = New System.ComponentModel.BackgroundWorker
                             AddHandler SerialWorker.DoWork, AddressOf RunSerialListener
                             AddHandler SerialWorker.RunWorkerCompleted, AddressOf OnSecondaryWorkerCompleted
@@ -196,7 +196,7 @@ Namespace Asap3ChannelSync
                         IsSessionOpen = True
 
                     Else
-                        MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 500)
+                        Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 500)
                     End If
                 End If
             Else
@@ -211,7 +211,7 @@ Namespace Asap3ChannelSync
         ''' directly here.
         ''' </summary>
         Public Sub StopCommunication()
-            If Asap3Shared.ASAP3CommunicationMode = Asap3Shared.transport.tcp Then
+            If Asap3Shared.ASAP3CommunicationMode = Asap3Shared.transport.TCPIP Then
 
                 If Not TcpWorker Is Nothing Then
                     TcpWorker.CancelAsync()
@@ -219,7 +219,7 @@ Namespace Asap3ChannelSync
                     CleanUpSession()
                 End If
 
-            ElseIf Asap3Shared.ASAP3CommunicationMode = Asap3Shared.transport.serial Then
+            ElseIf Asap3Shared.ASAP3CommunicationMode = Asap3Shared.transport.RS232 Then
 
                 If Not SerialWorker Is Nothing Then
                     SerialWorker.CancelAsync()
@@ -241,7 +241,7 @@ Namespace Asap3ChannelSync
             Dim listener As TcpListener = Nothing
 
             Try
-                Dim port As Integer = DeviceSession.AppContext.TcpPort
+                Dim port As Integer = AppGlobals.TCPPort
                 listener = New TcpListener(IPAddress.Any, port)
                 listener.Start()
 
@@ -369,8 +369,8 @@ Namespace Asap3ChannelSync
                 With Asap3Shared.Asap3SerialPort
                     ' SerialPortIndex is zero-based. Index 0 gives "COM1", and Trim strips the
                     ' leading space that Str puts before positive numbers.
-                    .PortName = "COM" & Trim(Str(DeviceSession.AppContext.SerialPortIndex + 1))
-                    .BaudRate = GetBaudRate(CShort(DeviceSession.AppContext.SerialSpeedIndex))
+                    .PortName = "COM" & Trim(Str(AppGlobals.ComNumberSerialPort + 1))
+                    .BaudRate = GetBaudRate(CShort(AppGlobals.BaudRateSerialPort))
                     .Parity = Parity.None
                     .DataBits = 8
                     .StopBits = StopBits.One
@@ -471,7 +471,7 @@ Namespace Asap3ChannelSync
         Private Sub ClearSlots()
             LoopReadChannels.Clear()
             SecondaryLunSlots.Clear()
-            If DeviceSession.AppContext.CalibrationMode = 1 Then
+            If GlobalVariables.CalibrationEnabled = 1 Then
                 LoopReadCalibrations.Clear()
                 SecondaryChannelSlots.Clear()
             End If
@@ -501,7 +501,7 @@ Namespace Asap3ChannelSync
                     End If
                     SyncLoopReadChannels()
                     SyncWriteChannels()
-                    If DeviceSession.AppContext.CalibrationMode = 1 Then
+                    If GlobalVariables.CalibrationEnabled = 1 Then
                         SyncLoopReadCalibrations()
                         SyncWriteCalibrations()
                     End If
@@ -541,7 +541,7 @@ Namespace Asap3ChannelSync
 
             SyncLoopReadChannels()
             SyncWriteChannels()
-            If DeviceSession.AppContext.CalibrationMode = 1 Then
+            If GlobalVariables.CalibrationEnabled = 1 Then
                 SyncLoopReadCalibrations()
                 SyncWriteCalibrations()
             End If

@@ -34,17 +34,17 @@ Partial Module AsapDataSync
                 ' The ContainsKey check sends an unknown name to the placeholder below instead of
                 ' letting the indexer throw KeyNotFoundException.
                 If Device.channelsDictionary.ContainsKey(channel.channelname) Then
-                    entry.Channel = New Asap3ClassLibrary.Asap3Channel(Device.channelsDictionary(channel.channelname).AsapName,
+                    entry.Definition = New Asap3ClassLibrary.Asap3Channel(Device.channelsDictionary(channel.channelname).AsapName,
                                                                        Device.channelsDictionary(channel.channelname).Unit,
                                                                        Device.channelsDictionary(channel.channelname).Address,
                                                                        Device.channelsDictionary(channel.channelname).Size,
                                                                        Device.channelsDictionary(channel.channelname).NByteSingleValue,
                                                                        Device.channelsDictionary(channel.channelname).IsSigned,
                                                                        Device.channelsDictionary(channel.channelname).IsFloat,
-                                                                       Device.channelsDictionary(channel.channelname).G1,
-                                                                       Device.channelsDictionary(channel.channelname).O1,
-                                                                       Device.channelsDictionary(channel.channelname).G2,
-                                                                       Device.channelsDictionary(channel.channelname).O2,
+                                                                       Device.channelsDictionary(channel.channelname).Gain1,
+                                                                       Device.channelsDictionary(channel.channelname).Offset1,
+                                                                       Device.channelsDictionary(channel.channelname).Gain2,
+                                                                       Device.channelsDictionary(channel.channelname).Offset2,
                                                                        Device.channelsDictionary(channel.channelname).MinimunValue,
                                                                        Device.channelsDictionary(channel.channelname).MaximunValue,
                                                                        Device.channelsDictionary(channel.channelname).MinimumIncrement,
@@ -53,7 +53,7 @@ Partial Module AsapDataSync
                     ' A name the device does not know still gets a row, marked by the " ???"
                     ' suffix, with no unit, zero address and size, and zero limits. The "0.#"
                     ' format shows at most one decimal: 12.34 appears as "12.3" and 7 as "7".
-                    entry.Channel = New Asap3ClassLibrary.Asap3Channel(channel.channelname & " ???",
+                    entry.Definition = New Asap3ClassLibrary.Asap3Channel(channel.channelname & " ???",
                                                                        "",
                                                                        0UL,
                                                                        0,
@@ -107,23 +107,23 @@ Partial Module AsapDataSync
                 entry.IsValid = channel.validValue
                 entry.Flags = channel.emulatorLUN
                 If Device.channelsDictionary.ContainsKey(channel.channelname) Then
-                    entry.Channel = New Asap3ClassLibrary.Asap3Channel(Device.channelsDictionary(channel.channelname).AsapName,
+                    entry.Definition = New Asap3ClassLibrary.Asap3Channel(Device.channelsDictionary(channel.channelname).AsapName,
                                                                        Device.channelsDictionary(channel.channelname).Unit,
                                                                        Device.channelsDictionary(channel.channelname).Address,
                                                                        Device.channelsDictionary(channel.channelname).Size,
                                                                        Device.channelsDictionary(channel.channelname).NByteSingleValue,
                                                                        Device.channelsDictionary(channel.channelname).IsSigned,
                                                                        Device.channelsDictionary(channel.channelname).IsFloat,
-                                                                       Device.channelsDictionary(channel.channelname).G1,
-                                                                       Device.channelsDictionary(channel.channelname).O1,
-                                                                       Device.channelsDictionary(channel.channelname).G2,
-                                                                       Device.channelsDictionary(channel.channelname).O2,
+                                                                       Device.channelsDictionary(channel.channelname).Gain1,
+                                                                       Device.channelsDictionary(channel.channelname).Offset1,
+                                                                       Device.channelsDictionary(channel.channelname).Gain2,
+                                                                       Device.channelsDictionary(channel.channelname).Offset2,
                                                                        Device.channelsDictionary(channel.channelname).MinimunValue,
                                                                        Device.channelsDictionary(channel.channelname).MaximunValue,
                                                                        Device.channelsDictionary(channel.channelname).MinimumIncrement,
                                                                        Device.channelsDictionary(channel.channelname).Format)
                 Else
-                    entry.Channel = New Asap3ClassLibrary.Asap3Channel(channel.channelname & " ???",
+                    entry.Definition = New Asap3ClassLibrary.Asap3Channel(channel.channelname & " ???",
                                                                        "",
                                                                        0UL,
                                                                        0,

@@ -71,14 +71,14 @@ Partial Module AsapDataSync
 
                 ' Each cell is written only when its text differs, so unchanged rows are not
                 ' touched on every pass.
-                If CType(AppRow.Cells("Time").Value, String) <> MessageBoxHelper.FormatValue(Item.Timestamp, "yyyy/MM/dd HH:mm:ss.fff") Then
-                    AppRow.Cells("Time").Value = MessageBoxHelper.FormatValue(Item.Timestamp, "yyyy/MM/dd HH:mm:ss.fff")
+                If CType(AppRow.Cells("Time").Value, String) <> Utilities.AppHelpers.FormatValue(Item.Timestamp, "yyyy/MM/dd HH:mm:ss.fff") Then
+                    AppRow.Cells("Time").Value = Utilities.AppHelpers.FormatValue(Item.Timestamp, "yyyy/MM/dd HH:mm:ss.fff")
                 End If
 
                 ' An entry that is not valid is shown as "#" instead of a formatted value.
                 If Item.IsValid Then
-                    If CType(AppRow.Cells("Value").Value, String) <> MessageBoxHelper.FormatValue(Item.Value, Item.Definition.Format) Then
-                        AppRow.Cells("Value").Value = MessageBoxHelper.FormatValue(Item.Value, Item.Definition.Format)
+                    If CType(AppRow.Cells("Value").Value, String) <> Utilities.AppHelpers.FormatValue(Item.Value, Item.Definition.Format) Then
+                        AppRow.Cells("Value").Value = Utilities.AppHelpers.FormatValue(Item.Value, Item.Definition.Format)
                     End If
                 Else
                     If CType(AppRow.Cells("Value").Value, String) <> "#" Then
@@ -131,13 +131,13 @@ Partial Module AsapDataSync
 
                 End If
 
-                If CType(AppRow.Cells("Time").Value, String) <> MessageBoxHelper.FormatValue(Item.Timestamp, "yyyy/MM/dd HH:mm:ss.fff") Then
-                    AppRow.Cells("Time").Value = MessageBoxHelper.FormatValue(Item.Timestamp, "yyyy/MM/dd HH:mm:ss.fff")
+                If CType(AppRow.Cells("Time").Value, String) <> Utilities.AppHelpers.FormatValue(Item.Timestamp, "yyyy/MM/dd HH:mm:ss.fff") Then
+                    AppRow.Cells("Time").Value = Utilities.AppHelpers.FormatValue(Item.Timestamp, "yyyy/MM/dd HH:mm:ss.fff")
                 End If
 
                 If Item.IsValid Then
-                    If CType(AppRow.Cells("Value").Value, String) <> MessageBoxHelper.FormatValue(Item.Value, Item.Definition.Format) Then
-                        AppRow.Cells("Value").Value = MessageBoxHelper.FormatValue(Item.Value, Item.Definition.Format)
+                    If CType(AppRow.Cells("Value").Value, String) <> Utilities.AppHelpers.FormatValue(Item.Value, Item.Definition.Format) Then
+                        AppRow.Cells("Value").Value = Utilities.AppHelpers.FormatValue(Item.Value, Item.Definition.Format)
                     End If
                 Else
                     If CType(AppRow.Cells("Value").Value, String) <> "#" Then
@@ -154,7 +154,7 @@ Partial Module AsapDataSync
 
         ' The calibration tables refresh only in ViewMode 1. IsRefreshing must be cleared on this
         ' early return too.
-        If Not DeviceSession.AppContext.ViewMode = 1 Then
+        If Not GlobalVariables.CalibrationEnabled = 1 Then
             IsRefreshing = False
             Return
         End If
@@ -194,8 +194,8 @@ Partial Module AsapDataSync
 
                 End If
 
-                If CType(AppRow.Cells("Time").Value, String) <> MessageBoxHelper.FormatValue(item.UpdatedAt, "yyyy/MM/dd HH:mm:ss.fff") Then
-                    AppRow.Cells("Time").Value = MessageBoxHelper.FormatValue(item.UpdatedAt, "yyyy/MM/dd HH:mm:ss.fff")
+                If CType(AppRow.Cells("Time").Value, String) <> Utilities.AppHelpers.FormatValue(item.UpdatedAt, "yyyy/MM/dd HH:mm:ss.fff") Then
+                    AppRow.Cells("Time").Value = Utilities.AppHelpers.FormatValue(item.UpdatedAt, "yyyy/MM/dd HH:mm:ss.fff")
                 End If
 
                 ' Child rows are filled from Labels only while IsDirty is set. Otherwise any child
@@ -250,8 +250,8 @@ Partial Module AsapDataSync
 
                 End If
 
-                If CType(AppRow.Cells("Time").Value, String) <> MessageBoxHelper.FormatValue(Item.UpdatedAt, "yyyy/MM/dd HH:mm:ss.fff") Then
-                    AppRow.Cells("Time").Value = MessageBoxHelper.FormatValue(Item.UpdatedAt, "yyyy/MM/dd HH:mm:ss.fff")
+                If CType(AppRow.Cells("Time").Value, String) <> Utilities.AppHelpers.FormatValue(Item.UpdatedAt, "yyyy/MM/dd HH:mm:ss.fff") Then
+                    AppRow.Cells("Time").Value = Utilities.AppHelpers.FormatValue(Item.UpdatedAt, "yyyy/MM/dd HH:mm:ss.fff")
                 End If
 
                 If Item.IsDirty Then
@@ -351,7 +351,7 @@ Partial Module AsapDataSync
 
             ' A lost connection sets ConnectionState to 2 and stops communication. Permissions are
             ' not read in that case.
-            If Not DeviceSession.AppContext.Connections(0).ECTCommObj.SCO_IlClientEstConnessoAlServer(False) Then
+            If Not DeviceSession.AppContext.CommChannels(0).ECTCommObj.SCO_IlClientEstConnessoAlServer(False) Then
                 DeviceSession.AppContext.ConnectionState = 2
                 StopCommunication()
             Else

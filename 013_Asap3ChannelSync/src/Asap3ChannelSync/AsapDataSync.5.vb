@@ -1,6 +1,7 @@
 Imports Asap3ClassLibrary
 Imports TalvaLor, DorroLio
 Imports CalneZa
+Imports EvneZa = CalneZa.EvneZa
 
 Namespace Asap3ChannelSync
 Partial Module AsapDataSync
@@ -95,7 +96,7 @@ Partial Module AsapDataSync
             If Not Device.channelsDictionary.ContainsKey(ASAPname) Then
                 Dim FactoryName As String = ""
                 Dim TabAdr As Integer = -1
-                If DeviceSession.AppContext.pubb_DevIDVAR(0).ECTCommObj.DevIDVAR(il_device).ElfOriented Then
+                If DeviceSession.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(il_device).ElfOriented Then
                     ' If the column is missing or DBNull, FactoryName stays "" and TabAdr stays
                     ' -1.
                     Try
@@ -138,7 +139,7 @@ Partial Module AsapDataSync
                 EvneZa.GetScalingParameters(riga_trovata, dbDataSet.Tables("CalibrationScalings"), "Channel_ScalingID", byterifa, bytesca, slebyterifa, slebytesca)
 
                 Dim ElfVar As New MyVarAddressAndSize
-                If DeviceSession.AppContext.pubb_DevIDVAR(0).ECTCommObj.DevIDVAR(il_device_base).ElfOriented Then
+                If DeviceSession.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(il_device_base).ElfOriented Then
                     ElfVar.VarSource.FactoryName = FactoryName
                     ElfVar.VarSource.Type = ECTConst.AddressType.ELF_SingleValue
                 Else
@@ -146,7 +147,7 @@ Partial Module AsapDataSync
                     ElfVar.VarSource.Type = ECTConst.AddressType.ECU_StaticTable_simple
                 End If
 
-                ElfVar.RicalcolaIndirizzoASize(DeviceSession.AppContext.pubb_DevIDVAR(0).ECTCommObj, il_device_base, True)
+                ElfVar.RicalcolaIndirizzoASize(DeviceSession.AppContext.CommChannels(0).ECTCommObj, il_device_base, True)
                 Dim IndirizzoVeroVariabile_long As ULong = ElfVar.VarSource.FullAddressProperty(DeviceSession.AppContext.blockLayout).ReadOnlyAddressValue
                 Dim VarSize As Integer = ElfVar.VarSource.VariableDesignedSize(DeviceSession.AppContext.blockLayout)
 
@@ -163,7 +164,7 @@ Partial Module AsapDataSync
                 Dim myCanReadFloat As Boolean = EvneZa.IsFloat(ElfVarType)
 
                 Dim Bsize As Integer = 0
-                If DeviceSession.AppContext.pubb_DevIDVAR(0).ECTCommObj.DevIDVAR(il_device_base).ElfOriented Then
+                If DeviceSession.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(il_device_base).ElfOriented Then
                     Bsize = riga_trovata("NByteSingleValue")
                 Else
                     ' For these ASAP types each element is one byte; any other type uses the whole
@@ -211,7 +212,7 @@ Partial Module AsapDataSync
         ' Index 0 of Device.Calibration is never visited, so calibration types start at 1.
         For tipocalib = 1 To Device.Calibration.Length - 1
             If Device.Calibration(tipocalib).Enabled Then
-                Device.Calibration(tipocalib).e4startAddress = DeviceSession.AppContext.pubb_DevIDVAR(0).ECTCommObj.Get_XA_AMMStartAddress(DeviceSession.AppContext.blockLayout, il_device, Device.Calibration(tipocalib).CalibrationMemoryMapRow, "XA_AMMStartAddress")
+                Device.Calibration(tipocalib).e4startAddress = DeviceSession.AppContext.CommChannels(0).ECTCommObj.Get_XA_AMMStartAddress(DeviceSession.AppContext.blockLayout, il_device, Device.Calibration(tipocalib).CalibrationMemoryMapRow, "XA_AMMStartAddress")
                 If Not Device.Calibration(tipocalib).e4startAddress.IsOK Then
                     ' Every failure in this sub sets the flag to False and exits at once, so later
                     ' calibration types are not loaded. The sub never sets the flag to True, so on
@@ -221,7 +222,7 @@ Partial Module AsapDataSync
                 End If
 
                 Dim elements As Integer = 0
-                If Not DeviceSession.AppContext.pubb_DevIDVAR(0).ECTCommObj.GetLunghezzaTabella(DeviceSession.AppContext.blockLayout, Device.Calibration(tipocalib).CalibrationMemoryMapRow, il_device, "XA_AMMStartAddress", "XA_AMMStopAddress", "XAV_SizeValue", elements) Then
+                If Not DeviceSession.AppContext.CommChannels(0).ECTCommObj.GetLunghezzaTabella(DeviceSession.AppContext.blockLayout, Device.Calibration(tipocalib).CalibrationMemoryMapRow, il_device, "XA_AMMStartAddress", "XA_AMMStopAddress", "XAV_SizeValue", elements) Then
                     FailedCalibrationMemoryMap = False
                     Exit Sub
                 End If
@@ -229,7 +230,7 @@ Partial Module AsapDataSync
                 Device.Calibration(tipocalib).CalibrationSize = elements
 
                 Dim QFPageEraseSize_temp As Boolean
-                Device.Calibration(tipocalib).DD_PageSize = DeviceSession.AppContext.pubb_DevIDVAR(0).ECTCommObj.PageSizeFromOpenedDatabase(Device.Calibration(tipocalib).CalibrationMemoryMapRow, "", QFPageEraseSize_temp)
+                Device.Calibration(tipocalib).DD_PageSize = ZenbeDor.PageSizeFromOpenedDatabase(Device.Calibration(tipocalib).CalibrationMemoryMapRow, "", QFPageEraseSize_temp)
                 Device.Calibration(tipocalib).PausaFlag = QFPageEraseSize_temp
                 ' The MaxDownloadBuffer column must exist in the memory map row. A zero or
                 ' negative value makes DownloadRange pick its default block size.
@@ -242,17 +243,17 @@ Partial Module AsapDataSync
                     Device.Calibration(tipocalib).ReadOnlyFlag = False
                 End If
 
-                Device.Calibration(tipocalib).DD_ByteUpdateDelay = DeviceSession.AppContext.pubb_DevIDVAR(0).ECTCommObj.ByteUpdateDelayFromOpenedDatabase(Device.Calibration(tipocalib).CalibrationMemoryMapRow, "")
+                Device.Calibration(tipocalib).DD_ByteUpdateDelay = ZenbeDor.ByteUpdateDelayFromOpenedDatabase(Device.Calibration(tipocalib).CalibrationMemoryMapRow, "")
 
                 Dim passwordAddress As New AddressS
-                Dim QFthereIsParola As Boolean = DeviceSession.AppContext.pubb_DevIDVAR(0).ECTCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(Device.Calibration(tipocalib).CalibrationMemoryMapRow, il_device, EvneZa.ContenutoCampoStpp(CsiData), MapPassword <> "", passwordAddress)
+                Dim QFthereIsParola As Boolean = DeviceSession.AppContext.CommChannels(0).ECTCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(Device.Calibration(tipocalib).CalibrationMemoryMapRow, il_device, EvneZa.ContenutoCampoStpp(CsiData), MapPassword <> "", passwordAddress)
 
                 ' When the table has a password, its address must resolve; otherwise message 32 is
                 ' shown and loading stops.
                 If QFthereIsParola Then
                     If Not passwordAddress.IsOK Then
                         Dim testopercaratteri(-1) As String
-                        MessageDialogs.MessageBoxHelper.ShowLanguageMessage(MDIMainForm, DeviceSession.AppContext.My_Language, DeviceSession.AppContext.My_LanguageTable, DeviceSession.AppContext.My_Language_Index, MsgBoxStyle.OkOnly, 32, testopercaratteri)
+                        Utilities.AppHelpers.ShowDataSetMessage(MDIMainForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 32, testopercaratteri)
                         FailedCalibrationMemoryMap = False
                         Exit Sub
                     End If
@@ -267,10 +268,10 @@ Partial Module AsapDataSync
                     ' Only after a successful password check is the map opened with MapPassword. A
                     ' changed password is passed on to CalibrationPasswordHasChanged, and a failed
                     ' check stops loading.
-                    If DeviceSession.AppContext.PasswordChecker.Check_Parola_Tabelle(Asap3MainForm.Text, DeviceSession.AppContext.blockLayout, DeviceSession.AppContext.pubb_DevIDVAR(0).ECTCommObj, il_device, passwordAddress.ReadOnlyAddressValue, 1, DeviceSession.AppContext.My_LanguageTable, DeviceSession.AppContext.My_Language_Index, False, passwordOK, PasswordChanged) Then
-                        DeviceSession.AppContext.pubb_DevIDVAR(0).ECTCommObj.ApriMappa(il_device, MapPassword, 1, DeviceSession.AppContext.blockLayout)
+                    If DeviceSession.AppContext.PasswordChecker.Check_Parola_Tabelle(Asap3MainForm.Text, DeviceSession.AppContext.blockLayout, DeviceSession.AppContext.CommChannels(0).ECTCommObj, il_device, passwordAddress.ReadOnlyAddressValue, 1, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, False, passwordOK, PasswordChanged) Then
+                        DeviceSession.AppContext.CommChannels(0).ECTCommObj.ApriMappa(il_device, MapPassword, 1, DeviceSession.AppContext.blockLayout)
                         If PasswordChanged Then
-                            Call CalibrationPasswordHasChanged(1, 1, SecurityProvider.PathHelper.GetBasePath())
+                            Call CalibrationPasswordHasChanged(1, 1, Asap3.ClsWindowMessaging.ManagerName)
                         End If
                     Else
                         FailedCalibrationMemoryMap = False
@@ -285,7 +286,7 @@ Partial Module AsapDataSync
                 ' None shows message 43 and stops loading.
                 If Device.Calibration(tipocalib).AsapDescriptors.Count > 1 Then
                     Dim descrizionitabelle As New frmListaStringhePlain
-                    EvneZa.Carico_lingua_form(DeviceSession.AppContext.My_Language, DeviceSession.AppContext.My_Language_Index, descrizionitabelle, "frmListaStringhePlain", False)
+                    EvneZa.Carico_lingua_form(DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.LanguageCode, descrizionitabelle, "frmListaStringhePlain", False)
 
                     descrizionitabelle.My_MultiSelectFlag = False
                     descrizionitabelle.My_RecordsCount = 0
@@ -323,7 +324,7 @@ Partial Module AsapDataSync
                     selectedAddress = ValEsa(Device.Calibration(tipocalib).AsapDescriptors(0).Item("Address"))
                 Else
                     Dim testopercaratteri(-1) As String
-                    MessageDialogs.MessageBoxHelper.ShowLanguageMessage(MDIMainForm, DeviceSession.AppContext.My_Language, DeviceSession.AppContext.My_LanguageTable, DeviceSession.AppContext.My_Language_Index, MsgBoxStyle.OkOnly, 43, testopercaratteri)
+                    Utilities.AppHelpers.ShowDataSetMessage(MDIMainForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 43, testopercaratteri)
                     FailedCalibrationMemoryMap = False
                     Exit Sub
                 End If
@@ -363,7 +364,7 @@ Partial Module AsapDataSync
                         If Not Device.calibrationItemsDictionary.ContainsKey(Device.Calibration(tipocalib).OGGETTI_ARRAY(jj).ASAPName) Then
                             Device.calibrationItemsDictionary.Add(Device.Calibration(tipocalib).OGGETTI_ARRAY(jj).ASAPName, tmpAsap3CalibrationItem)
                         Else
-                            MessageDialogs.MessageBoxHelper.ShowMessage(Asap3MainForm, "The key " & Device.Calibration(tipocalib).OGGETTI_ARRAY(jj).ASAPName & " is duplicated!", MsgBoxStyle.Exclamation, "")
+                            Utilities.AppHelpers.ShowMessage(Asap3MainForm, "The key " & Device.Calibration(tipocalib).OGGETTI_ARRAY(jj).ASAPName & " is duplicated!", MsgBoxStyle.Exclamation, "")
                         End If
 
                     End If
@@ -427,7 +428,7 @@ Partial Module AsapDataSync
         np = CInt(Int(nele / nmax_temp))
         resto = nele - (nmax_temp * np)
         For i = 1 To np
-            QF_ret_code_temp = DeviceSession.AppContext.pubb_DevIDVAR(0).ECTCommObj.SCO_Download_All_From_ECU_Memory_To_Base0_Buffer(ValsStructured, nbid, start_add, nmax_temp, riga_come_letta) = 1
+            QF_ret_code_temp = DeviceSession.AppContext.CommChannels(0).ECTCommObj.SCO_Download_All_From_ECU_Memory_To_Base0_Buffer(ValsStructured, nbid, start_add, nmax_temp, riga_come_letta) = 1
             If Not QF_ret_code_temp Then
                 QFStato = False
                 Return QFStato
@@ -447,7 +448,7 @@ Partial Module AsapDataSync
             End If
         Next
         If resto > 0 Then
-            QF_ret_code_temp = DeviceSession.AppContext.pubb_DevIDVAR(0).ECTCommObj.SCO_Download_All_From_ECU_Memory_To_Base0_Buffer(ValsStructured, nbid, start_add, resto, riga_come_letta) = 1
+            QF_ret_code_temp = DeviceSession.AppContext.CommChannels(0).ECTCommObj.SCO_Download_All_From_ECU_Memory_To_Base0_Buffer(ValsStructured, nbid, start_add, resto, riga_come_letta) = 1
             If Not QF_ret_code_temp Then
                 QFStato = False
                 Return QFStato

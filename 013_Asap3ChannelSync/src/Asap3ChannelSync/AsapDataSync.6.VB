@@ -301,16 +301,16 @@ Partial Module AsapDataSync
                     Select Case Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).lunghezza_in_bytes.QByte
                         Case 4, 2, 1
                             'alternativa modo corto
-                            If curObj.riga(2).Assoluto() Then
-                                curObj.riga(2).MinEdit = curObj.riga(3).ParaDes1()
-                                curObj.riga(2).MaxEdit = curObj.riga(3).ParaDes2()
+                            If curObj.riga(2).Assoluto Then
+                                curObj.riga(2).MinEdit = curObj.riga(3).ParaDes1
+                                curObj.riga(2).MaxEdit = curObj.riga(3).ParaDes2
                             Else
-                                curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1())
+                                curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1)
                                 If Not UpdateRowLimits(calIndex, Indice, 2, variableDictionary, False) Then
                                     If xbFromDict Then
                                         GoTo uscita
                                     Else
-                                        MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                        Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                         GoTo uscita
                                     End If
 
@@ -325,16 +325,16 @@ Partial Module AsapDataSync
                     Exit Select
                     'End modifica 18/10/2018
                 Case 9
-                    If curObj.riga(2).Assoluto() Then
-                        curObj.riga(2).MinEdit = curObj.riga(3).ParaDes1()
-                        curObj.riga(2).MaxEdit = curObj.riga(3).ParaDes2()
+                    If curObj.riga(2).Assoluto Then
+                        curObj.riga(2).MinEdit = curObj.riga(3).ParaDes1
+                        curObj.riga(2).MaxEdit = curObj.riga(3).ParaDes2
                     Else
-                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1())
+                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 2, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
@@ -345,13 +345,13 @@ Partial Module AsapDataSync
                 Case 7 'curva guadagno offset
                     curObj.tipondim = 1
                     curObj.tipoBP = 2
-                    If Not curObj.riga(2).Assoluto() Then
-                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1())
+                    If Not curObj.riga(2).Assoluto Then
+                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 2, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
@@ -359,13 +359,13 @@ Partial Module AsapDataSync
 
                     End If
                     curObj.riga(2).riduci_i_limiti(curObj.BytesSingolaVar, curObj.lunghezza_in_bytes, curObj.Signed, curObj.FloatValue)
-                    If Not curObj.riga(3).Assoluto() Then
-                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1())
+                    If Not curObj.riga(3).Assoluto Then
+                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 3, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
@@ -376,26 +376,26 @@ Partial Module AsapDataSync
                 Case 8 '*curva tied up
                     curObj.tipondim = 2
                     curObj.tipoBP = 2
-                    If Not curObj.riga(2).Assoluto() Then
-                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1())
+                    If Not curObj.riga(2).Assoluto Then
+                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 2, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
                         End If
                     End If
                     curObj.riga(2).riduci_i_limiti(curObj.BytesSingolaVar, curObj.lunghezza_in_bytes, curObj.Signed, curObj.FloatValue)
-                    If Not curObj.riga(3).Assoluto() Then
-                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1())
+                    If Not curObj.riga(3).Assoluto Then
+                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 3, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
@@ -403,13 +403,13 @@ Partial Module AsapDataSync
                     End If
                     curObj.riga(3).riduci_i_limiti(curObj.BytesSingolaVar, curObj.lunghezza_in_bytes, curObj.Signed, curObj.FloatValue)
 
-                    If Not curObj.riga(4).Assoluto() Then
-                        curObj.riga(4).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(4).ParaDes1())
+                    If Not curObj.riga(4).Assoluto Then
+                        curObj.riga(4).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(4).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 4, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
@@ -420,26 +420,26 @@ Partial Module AsapDataSync
                 Case 2 'curva
                     curObj.tipondim = 1
                     curObj.tipoBP = 1
-                    If Not curObj.riga(2).Assoluto() Then
-                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1())
+                    If Not curObj.riga(2).Assoluto Then
+                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 2, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
                         End If
                     End If
                     curObj.riga(2).riduci_i_limiti(curObj.BytesSingolaVar, curObj.lunghezza_in_bytes, curObj.Signed, curObj.FloatValue)
-                    If Not curObj.riga(3).Assoluto() Then
-                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1())
+                    If Not curObj.riga(3).Assoluto Then
+                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 3, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
@@ -449,39 +449,39 @@ Partial Module AsapDataSync
                 Case 3 '*curva shift dx
                     curObj.tipondim = 2
                     curObj.tipoBP = 1
-                    If Not curObj.riga(2).Assoluto() Then
-                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1())
+                    If Not curObj.riga(2).Assoluto Then
+                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 2, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
                         End If
                     End If
                     curObj.riga(2).riduci_i_limiti(curObj.BytesSingolaVar, curObj.lunghezza_in_bytes, curObj.Signed, curObj.FloatValue)
-                    If Not curObj.riga(3).Assoluto() Then
-                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1())
+                    If Not curObj.riga(3).Assoluto Then
+                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 3, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
                         End If
                     End If
                     curObj.riga(3).riduci_i_limiti(curObj.BytesSingolaVar, curObj.lunghezza_in_bytes, curObj.Signed, curObj.FloatValue)
-                    If Not curObj.riga(4).Assoluto() Then
-                        curObj.riga(4).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(4).ParaDes1())
+                    If Not curObj.riga(4).Assoluto Then
+                        curObj.riga(4).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(4).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 4, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
@@ -489,13 +489,13 @@ Partial Module AsapDataSync
                     End If
                     curObj.riga(4).riduci_i_limiti(curObj.BytesSingolaVar, curObj.lunghezza_in_bytes, curObj.Signed, curObj.FloatValue)
                     If curObj.ThreeD_type Then
-                        If Not curObj.riga(1).Assoluto() Then
-                            curObj.riga(1).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(1).ParaDes1())
+                        If Not curObj.riga(1).Assoluto Then
+                            curObj.riga(1).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(1).ParaDes1)
                             If Not UpdateRowLimits(calIndex, Indice, 1, variableDictionary, False) Then
                                 If xbFromDict Then
                                     GoTo uscita
                                 Else
-                                    MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                    Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                     GoTo uscita
                                 End If
                             End If
@@ -505,26 +505,26 @@ Partial Module AsapDataSync
                     curObj.tipondim = 1
                     curObj.tipoBP = 1
                     curObj.BytesSingolaVar = 2
-                    If Not curObj.riga(2).Assoluto() Then
-                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1())
+                    If Not curObj.riga(2).Assoluto Then
+                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 2, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
                         End If
                     End If
                     curObj.riga(2).riduci_i_limiti(curObj.BytesSingolaVar, curObj.lunghezza_in_bytes, curObj.Signed, curObj.FloatValue)
-                    If Not curObj.riga(3).Assoluto() Then
-                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1())
+                    If Not curObj.riga(3).Assoluto Then
+                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 3, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
@@ -535,39 +535,39 @@ Partial Module AsapDataSync
                     curObj.tipondim = 2
                     curObj.tipoBP = 1
                     curObj.BytesSingolaVar = 2
-                    If Not curObj.riga(2).Assoluto() Then
-                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1())
+                    If Not curObj.riga(2).Assoluto Then
+                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 2, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
                         End If
                     End If
                     curObj.riga(2).riduci_i_limiti(curObj.BytesSingolaVar, curObj.lunghezza_in_bytes, curObj.Signed, curObj.FloatValue)
-                    If Not curObj.riga(3).Assoluto() Then
-                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1())
+                    If Not curObj.riga(3).Assoluto Then
+                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 3, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
                         End If
                     End If
                     curObj.riga(3).riduci_i_limiti(curObj.BytesSingolaVar, curObj.lunghezza_in_bytes, curObj.Signed, curObj.FloatValue)
-                    If Not curObj.riga(4).Assoluto() Then
-                        curObj.riga(4).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(4).ParaDes1())
+                    If Not curObj.riga(4).Assoluto Then
+                        curObj.riga(4).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(4).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 4, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
@@ -575,13 +575,13 @@ Partial Module AsapDataSync
                     End If
                     curObj.riga(4).riduci_i_limiti(curObj.BytesSingolaVar, curObj.lunghezza_in_bytes, curObj.Signed, curObj.FloatValue)
                     If curObj.ThreeD_type Then
-                        If Not curObj.riga(1).Assoluto() Then
-                            curObj.riga(1).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(1).ParaDes1())
+                        If Not curObj.riga(1).Assoluto Then
+                            curObj.riga(1).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(1).ParaDes1)
                             If Not UpdateRowLimits(calIndex, Indice, 1, variableDictionary, False) Then
                                 If xbFromDict Then
                                     GoTo uscita
                                 Else
-                                    MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                    Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                     GoTo uscita
                                 End If
                             End If
@@ -591,13 +591,13 @@ Partial Module AsapDataSync
                     curObj.tipondim = 1
                     curObj.tipoBP = 1
                     curObj.BytesSingolaVar = 1
-                    If Not curObj.riga(3).Assoluto() Then
-                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1())
+                    If Not curObj.riga(3).Assoluto Then
+                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 3, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
@@ -608,13 +608,13 @@ Partial Module AsapDataSync
                     curObj.tipondim = 1
                     curObj.tipoBP = 1
                     curObj.BytesSingolaVar = 2
-                    If Not curObj.riga(3).Assoluto() Then
-                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1())
+                    If Not curObj.riga(3).Assoluto Then
+                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 3, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
@@ -624,26 +624,26 @@ Partial Module AsapDataSync
                 Case 67 'curva1d_guadagno offset
                     curObj.tipondim = 1
                     curObj.tipoBP = 2
-                    If Not curObj.riga(2).Assoluto() Then
-                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1())
+                    If Not curObj.riga(2).Assoluto Then
+                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 2, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
                         End If
                     End If
                     curObj.riga(2).riduci_i_limiti(curObj.BytesSingolaVar, curObj.lunghezza_in_bytes, curObj.Signed, curObj.FloatValue)
-                    If Not curObj.riga(3).Assoluto() Then
-                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1())
+                    If Not curObj.riga(3).Assoluto Then
+                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 3, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
@@ -654,26 +654,26 @@ Partial Module AsapDataSync
                 Case 68 '*curva1d tied up
                     curObj.tipondim = 2
                     curObj.tipoBP = 2
-                    If Not curObj.riga(2).Assoluto() Then
-                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1())
+                    If Not curObj.riga(2).Assoluto Then
+                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 2, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
                         End If
                     End If
                     curObj.riga(2).riduci_i_limiti(curObj.BytesSingolaVar, curObj.lunghezza_in_bytes, curObj.Signed, curObj.FloatValue)
-                    If Not curObj.riga(3).Assoluto() Then
-                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1())
+                    If Not curObj.riga(3).Assoluto Then
+                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 3, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
@@ -681,13 +681,13 @@ Partial Module AsapDataSync
                     End If
                     curObj.riga(3).riduci_i_limiti(curObj.BytesSingolaVar, curObj.lunghezza_in_bytes, curObj.Signed, curObj.FloatValue)
 
-                    If Not curObj.riga(4).Assoluto() Then
-                        curObj.riga(4).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(4).ParaDes1())
+                    If Not curObj.riga(4).Assoluto Then
+                        curObj.riga(4).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(4).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 4, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
@@ -697,26 +697,26 @@ Partial Module AsapDataSync
                 Case 62 'curva1d
                     curObj.tipondim = 1
                     curObj.tipoBP = 1
-                    If Not curObj.riga(2).Assoluto() Then
-                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1())
+                    If Not curObj.riga(2).Assoluto Then
+                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 2, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
                         End If
                     End If
                     curObj.riga(2).riduci_i_limiti(curObj.BytesSingolaVar, curObj.lunghezza_in_bytes, curObj.Signed, curObj.FloatValue)
-                    If Not curObj.riga(3).Assoluto() Then
-                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1())
+                    If Not curObj.riga(3).Assoluto Then
+                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 3, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
@@ -726,39 +726,39 @@ Partial Module AsapDataSync
                 Case 63 '*curva1d_dx 'curva
                     curObj.tipondim = 2
                     curObj.tipoBP = 1
-                    If Not curObj.riga(2).Assoluto() Then
-                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1())
+                    If Not curObj.riga(2).Assoluto Then
+                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 2, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
                         End If
                     End If
                     curObj.riga(2).riduci_i_limiti(curObj.BytesSingolaVar, curObj.lunghezza_in_bytes, curObj.Signed, curObj.FloatValue)
-                    If Not curObj.riga(3).Assoluto() Then
-                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1())
+                    If Not curObj.riga(3).Assoluto Then
+                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 3, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
                         End If
                     End If
                     curObj.riga(3).riduci_i_limiti(curObj.BytesSingolaVar, curObj.lunghezza_in_bytes, curObj.Signed, curObj.FloatValue)
-                    If Not curObj.riga(4).Assoluto() Then
-                        curObj.riga(4).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(4).ParaDes1())
+                    If Not curObj.riga(4).Assoluto Then
+                        curObj.riga(4).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(4).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 4, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
@@ -769,26 +769,26 @@ Partial Module AsapDataSync
                     curObj.tipondim = 1
                     curObj.tipoBP = 1
                     curObj.BytesSingolaVar = 2
-                    If Not curObj.riga(2).Assoluto() Then
-                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1())
+                    If Not curObj.riga(2).Assoluto Then
+                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 2, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
                         End If
                     End If
                     curObj.riga(2).riduci_i_limiti(curObj.BytesSingolaVar, curObj.lunghezza_in_bytes, curObj.Signed, curObj.FloatValue)
-                    If Not curObj.riga(3).Assoluto() Then
-                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1())
+                    If Not curObj.riga(3).Assoluto Then
+                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 3, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
@@ -799,39 +799,39 @@ Partial Module AsapDataSync
                     curObj.tipondim = 2
                     curObj.tipoBP = 1
                     curObj.BytesSingolaVar = 2
-                    If Not curObj.riga(2).Assoluto() Then
-                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1())
+                    If Not curObj.riga(2).Assoluto Then
+                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 2, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
                         End If
                     End If
                     curObj.riga(2).riduci_i_limiti(curObj.BytesSingolaVar, curObj.lunghezza_in_bytes, curObj.Signed, curObj.FloatValue)
-                    If Not curObj.riga(3).Assoluto() Then
-                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1())
+                    If Not curObj.riga(3).Assoluto Then
+                        curObj.riga(3).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(3).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 3, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
                         End If
                     End If
                     curObj.riga(3).riduci_i_limiti(curObj.BytesSingolaVar, curObj.lunghezza_in_bytes, curObj.Signed, curObj.FloatValue)
-                    If Not curObj.riga(4).Assoluto() Then
-                        curObj.riga(4).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(4).ParaDes1())
+                    If Not curObj.riga(4).Assoluto Then
+                        curObj.riga(4).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(4).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 4, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
@@ -842,13 +842,13 @@ Partial Module AsapDataSync
                     curObj.tipondim = 1
                     curObj.tipoBP = 1
                     curObj.BytesSingolaVar = 1
-                    If Not curObj.riga(2).Assoluto() Then
-                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1())
+                    If Not curObj.riga(2).Assoluto Then
+                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 2, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
@@ -859,13 +859,13 @@ Partial Module AsapDataSync
                     curObj.tipondim = 1
                     curObj.tipoBP = 1
                     curObj.BytesSingolaVar = 2
-                    If Not curObj.riga(2).Assoluto() Then
-                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1())
+                    If Not curObj.riga(2).Assoluto Then
+                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 2, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
@@ -877,13 +877,13 @@ Partial Module AsapDataSync
                     curObj.tipondim = 2
                     curObj.tipoBP = 1
                     curObj.BytesSingolaVar = 1
-                    If Not curObj.riga(2).Assoluto() Then
-                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1())
+                    If Not curObj.riga(2).Assoluto Then
+                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 2, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 
@@ -894,13 +894,13 @@ Partial Module AsapDataSync
                     curObj.tipondim = 2
                     curObj.tipoBP = 1
                     curObj.BytesSingolaVar = 2
-                    If Not curObj.riga(2).Assoluto() Then
-                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1())
+                    If Not curObj.riga(2).Assoluto Then
+                        curObj.riga(2).indice_correlato = Device.Calibration(calIndex).indiceOggettoLim(curObj.riga(2).ParaDes1)
                         If Not UpdateRowLimits(calIndex, Indice, 2, variableDictionary, False) Then
                             If xbFromDict Then
                                 GoTo uscita
                             Else
-                                MessageDialogs.MessageBoxHelper.ShowMessage(ownerForm, DeviceSession.AppContext.MessageLanguage, DeviceSession.AppContext.MessageFile, DeviceSession.AppContext.ApplicationTitle, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
+                                Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 172, New String() {Device.Calibration(calIndex).OGGETTI_ARRAY(Indice).DescrizioneOggetto(DeviceSession.AppContext.LanguageIndex + 1)})
                                 GoTo uscita
                             End If
 

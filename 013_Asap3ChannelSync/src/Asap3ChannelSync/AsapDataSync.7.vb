@@ -29,7 +29,7 @@ Partial Module AsapDataSync
             Else
                 i = 0
             End If
-            retData(0) = CalneZa.MathModule.valore_dei_bit_integer(valX, i, m.byte_inizio.QBit, m.byte_inizio.QBit + (m.lunghezza_in_bytes.QBit - 1), DeviceSession.AppContext.Devices(0).ECTCommObj.DevIDVAR(NomeDevice).LSBMSB)
+            retData(0) = CalneZa.MathModule.valore_dei_bit_integer(valX, i, m.byte_inizio.QBit, m.byte_inizio.QBit + (m.lunghezza_in_bytes.QBit - 1), DeviceSession.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(NomeDevice).LSBMSB)
         Else
             k = CalneZa.MathModule.LimitaIntegerA(4, m.BytesSingolaVar)
             If k = 1 Then
@@ -40,7 +40,7 @@ Partial Module AsapDataSync
                 ' When LSBMSB is set, bytes are copied in the order read. When it is not set, they
                 ' are copied from the last slot down, so with 2 bytes the first byte read goes
                 ' into retData(1).
-                If DeviceSession.AppContext.Devices(0).ECTCommObj.DevIDVAR(NomeDevice).LSBMSB = True Then
+                If DeviceSession.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(NomeDevice).LSBMSB = True Then
                     app1 = 0
                     app2 = m.BytesSingolaVar - 1
                     flagFine = 1
@@ -90,7 +90,7 @@ Partial Module AsapDataSync
 
         If descArray.BytesSingolaVar = 2 Then
             wordSize = 2
-            If DeviceSession.AppContext.Devices(0).ECTCommObj.DevIDVAR(devName).LSBMSB = True Then
+            If DeviceSession.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(devName).LSBMSB = True Then
                 firstStart = 0
                 firstEnd = 1
                 secondStart = 0
@@ -169,7 +169,7 @@ Partial Module AsapDataSync
         ' Starts empty. On a result of 1 the version byte is taken from index 1 of the filled
         ' array.
         ReDim ddata(-1)
-        If DeviceSession.AppContext.Devices(0).ECTCommObj.SCO_ReadCAN_versioni(DeviceSession.AppContext.CanEnabled,
+        If DeviceSession.AppContext.CommChannels(0).ECTCommObj.SCO_ReadCAN_versioni(DeviceSession.AppContext.CanEnabled,
                                                                 DevName, CANAddress,
                                                                 1, ddata, t) = 1 Then
             DevProgr = ddata(1)
@@ -182,8 +182,8 @@ Partial Module AsapDataSync
     End Function
 
     Private Structure AsapValueEntry
-        Dim Channel As Asap3ClassLibrary.Asap3Channel
-        Dim IsActive As Boolean
+        Dim Definition As Asap3ClassLibrary.Asap3Channel
+        Dim IsValid As Boolean
         Dim Value As Single
         Dim Timestamp As Date
         Dim Flags As Short
@@ -253,7 +253,7 @@ Partial Module AsapDataSync
             strL = Replace(strFormula, "#B", CStr(0).Trim)
             strR = Replace(strFormula, "#B", CStr(CDbl(MAXVAL)).Trim)
             Dim lista As New List(Of String)()
-            Dim Eval As Object = GetEvaluator().Eval(strL, lista)
+            Dim Eval As Object = EvaluatorTest.Eval(strL, lista)
             Try
 
                 ' If Val fails, the error is logged and the end stays 0.
@@ -262,7 +262,7 @@ Partial Module AsapDataSync
                 CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
             End Try
             lista = New List(Of String)()
-            Eval = GetEvaluator().Eval(strR, lista)
+            Eval = EvaluatorTest.Eval(strR, lista)
             Try
 
                 doOld = Val(Eval)

@@ -68,20 +68,20 @@ Partial Module AsapDataSync
     Public Sub ShowAuthorizationFailure(ByVal caller As Form, ByVal PreloadpGrid As DataSet, ByVal pGrid As DataSet, _
                                         ByVal title As String, Optional ByVal Macro As String() = Nothing)
         Dim ReasonOfFailure As TalvaLor.SyneBex.RAGIONE_FALLIMENTO
-        ' The reason is always read from the first entry of WK1tjMD4d0.
-        ReasonOfFailure = WK1tjMD4d0(0).ECTCommObj.RisultatoLetturaAutorizzazioni_RagioneFallimento
+        ' The reason is always read from the first entry of DeviceSession.AppContext.CommChannels.
+        ReasonOfFailure = DeviceSession.AppContext.CommChannels(0).ECTCommObj.RisultatoLetturaAutorizzazioni_RagioneFallimento
         ' Each failure reason shows its own message, 1400 to 1404. Any other reason shows nothing.
         Select Case ReasonOfFailure
-            Case SyneBex.RAGIONE_FALLIMENTO.NessunErrore
-                MessageBoxHelper.j22QCbeMyV(caller, PreloadpGrid, pGrid, title, MsgBoxStyle.OkOnly, 1400, Macro)
-            Case SyneBex.RAGIONE_FALLIMENTO.CNTERRORE
-                MessageBoxHelper.j22QCbeMyV(caller, PreloadpGrid, pGrid, title, MsgBoxStyle.OkOnly, 1401, Macro)
-            Case SyneBex.RAGIONE_FALLIMENTO.MACROERRORE
-                MessageBoxHelper.j22QCbeMyV(caller, PreloadpGrid, pGrid, title, MsgBoxStyle.OkOnly, 1402, Macro)
-            Case SyneBex.RAGIONE_FALLIMENTO.PASSWORDERRORE
-                MessageBoxHelper.j22QCbeMyV(caller, PreloadpGrid, pGrid, title, MsgBoxStyle.OkOnly, 1403, Macro)
-            Case SyneBex.RAGIONE_FALLIMENTO.TIMEOUTSCADUTO
-                MessageBoxHelper.j22QCbeMyV(caller, PreloadpGrid, pGrid, title, MsgBoxStyle.OkOnly, 1404, Macro)
+            Case SyneBex.RAGIONE_FALLIMENTO.NESSUNA
+                Utilities.AppHelpers.ShowDataSetMessage(caller, PreloadpGrid, pGrid, title, MsgBoxStyle.OkOnly, 1400, Macro)
+            Case SyneBex.RAGIONE_FALLIMENTO.COMUNICAZIONE
+                Utilities.AppHelpers.ShowDataSetMessage(caller, PreloadpGrid, pGrid, title, MsgBoxStyle.OkOnly, 1401, Macro)
+            Case SyneBex.RAGIONE_FALLIMENTO.SERVER
+                Utilities.AppHelpers.ShowDataSetMessage(caller, PreloadpGrid, pGrid, title, MsgBoxStyle.OkOnly, 1402, Macro)
+            Case SyneBex.RAGIONE_FALLIMENTO.CHECKSUM_ERRATA
+                Utilities.AppHelpers.ShowDataSetMessage(caller, PreloadpGrid, pGrid, title, MsgBoxStyle.OkOnly, 1403, Macro)
+            Case SyneBex.RAGIONE_FALLIMENTO.DLL
+                Utilities.AppHelpers.ShowDataSetMessage(caller, PreloadpGrid, pGrid, title, MsgBoxStyle.OkOnly, 1404, Macro)
         End Select
     End Sub
 
@@ -94,7 +94,7 @@ Partial Module AsapDataSync
         _loadedDeviceCount = 0
         DeviceIndex = 0
         Device = Nothing
-        mpbtM6BBMe.LoadDeviceList(Asap3MainForm, Q5EtSXRpGI, PathHelper.TAFtVJC6Ss(), False, True, False)
+        DeviceSession.AppContext.SharedData.LoadDeviceList(Asap3MainForm, DeviceSession.AppContext.RemoteInterface, AppGlobals.IDDeviceToAlter, Asap3.ClsWindowMessaging.ManagerName, False, True, False)
 
         Dim CurrentDeviceName As String
         Dim CurrentDeviceDescription As String
@@ -107,14 +107,14 @@ Partial Module AsapDataSync
             Dim Index_DevicesDataSet As Integer
             'The following loop checks if the name of a device and its description correspond to those 
             'passed in the parameters DeviceName and Description.
-            For Index_DevicesDataSet = 0 To mpbtM6BBMe.DevicesDataSet.Tables("Devices").Rows.Count - 1
-                If DeviceName = CStr(mpbtM6BBMe.DevicesDataSet.Tables("Devices").Rows(Index_DevicesDataSet)("DeviceName")) And _
-                    Description = CStr(mpbtM6BBMe.DevicesDataSet.Tables("Devices").Rows(Index_DevicesDataSet)("Description")) Then
+            For Index_DevicesDataSet = 0 To DeviceSession.AppContext.SharedData.DevicesDataSet.Tables("Devices").Rows.Count - 1
+                If DeviceName = CStr(DeviceSession.AppContext.SharedData.DevicesDataSet.Tables("Devices").Rows(Index_DevicesDataSet)("DeviceName")) And _
+                    Description = CStr(DeviceSession.AppContext.SharedData.DevicesDataSet.Tables("Devices").Rows(Index_DevicesDataSet)("Description")) Then
 
                     ' The first row matching both name and description wins.
                     DeviceIndex = 1
-                    Device = New Asap3Device(UCase(mpbtM6BBMe.GetDevice_Path_DaStringa(DeviceName) & "\" & DeviceName & ".XML"), DeviceName, _
-                                             WK1tjMD4d0(0).ECTCommObj)
+                    Device = New Asap3Device(UCase(DeviceSession.AppContext.SharedData.GetDevice_Path_DaStringa(DeviceName) & "\" & DeviceName & ".XML"), DeviceName, _
+                                             DeviceSession.AppContext.CommChannels(0).ECTCommObj)
 
                     Exit Sub
                 End If
@@ -131,28 +131,28 @@ Partial Module AsapDataSync
 
             Dim IndexDevicesDataSet As Integer
 
-            Dim defDevice As String = mpbtM6BBMe.LeggiDeviceBaseDaRegistro().Trim().ToUpper()
-            For IndexDevicesDataSet = 0 To mpbtM6BBMe.DevicesDataSet.Tables("Devices").Rows.Count - 1
+            Dim defDevice As String = DeviceSession.AppContext.SharedData.LeggiDeviceBaseDaRegistro().Trim().ToUpper()
+            For IndexDevicesDataSet = 0 To DeviceSession.AppContext.SharedData.DevicesDataSet.Tables("Devices").Rows.Count - 1
                 ' And binds tighter than Or, so a row is listed when ChildrenCount is 0, or when
                 ' it is negative and Main is set. Neither operator short-circuits, so all three
                 ' columns are converted on every row.
-                If CInt(mpbtM6BBMe.DevicesDataSet.Tables("Devices").Rows(IndexDevicesDataSet).Item("ChildrenCount")) = 0 _
+                If CInt(DeviceSession.AppContext.SharedData.DevicesDataSet.Tables("Devices").Rows(IndexDevicesDataSet).Item("ChildrenCount")) = 0 _
                    Or _
-                   CInt(mpbtM6BBMe.DevicesDataSet.Tables("Devices").Rows(IndexDevicesDataSet).Item("ChildrenCount")) < 0 _
+                   CInt(DeviceSession.AppContext.SharedData.DevicesDataSet.Tables("Devices").Rows(IndexDevicesDataSet).Item("ChildrenCount")) < 0 _
                    And _
-                   CBool(mpbtM6BBMe.DevicesDataSet.Tables("Devices").Rows(IndexDevicesDataSet).Item("Main")) Then
+                   CBool(DeviceSession.AppContext.SharedData.DevicesDataSet.Tables("Devices").Rows(IndexDevicesDataSet).Item("Main")) Then
 
-                    CurrentDeviceName = CStr(mpbtM6BBMe.DevicesDataSet.Tables("Devices").Rows(IndexDevicesDataSet).Item("DeviceName"))
-                    CurrentDeviceDescription = CStr(mpbtM6BBMe.DevicesDataSet.Tables("Devices").Rows(IndexDevicesDataSet).Item("Description"))
+                    CurrentDeviceName = CStr(DeviceSession.AppContext.SharedData.DevicesDataSet.Tables("Devices").Rows(IndexDevicesDataSet).Item("DeviceName"))
+                    CurrentDeviceDescription = CStr(DeviceSession.AppContext.SharedData.DevicesDataSet.Tables("Devices").Rows(IndexDevicesDataSet).Item("Description"))
 
                     ' A listed row with an empty name ends the whole selection. The list is never
                     ' shown and Device stays Nothing.
                     If CurrentDeviceName <> "" Then
                         Dim DeviceFilePath As String
 
-                        DeviceFilePath = UCase(mpbtM6BBMe.GetDevice_PathAndCompleteName(IndexDevicesDataSet))
+                        DeviceFilePath = UCase(DeviceSession.AppContext.SharedData.GetDevice_PathAndCompleteName(IndexDevicesDataSet))
 
-                        If mpbtM6BBMe.DtbHaAsap(IndexDevicesDataSet) Then
+                        If DeviceSession.AppContext.SharedData.DtbHaAsap(IndexDevicesDataSet) Then
                             DeviceListContainer.AddItem(CurrentDeviceName, 0, CurrentDeviceDescription)
                         End If
                     Else
@@ -185,10 +185,10 @@ Partial Module AsapDataSync
             ' The flag is forced True only while the modal list is open, then put back to its
             ' previous value.
             Dim OldListVisible As Boolean
-            OldListVisible = bX0tOO7jm6
-            bX0tOO7jm6 = True
+            OldListVisible = Globals.SessionState.enableTimer
+            Globals.SessionState.enableTimer = True
             DeviceListContainer.ShowDialog(Asap3MainForm)
-            bX0tOO7jm6 = OldListVisible
+            Globals.SessionState.enableTimer = OldListVisible
 
 
             If DeviceListContainer.ListContainer_SelectedCount = 0 Then
@@ -205,8 +205,8 @@ Partial Module AsapDataSync
                     CurrentDeviceName = UCase(CurrentDeviceName)
                     ' The file path is the upper-cased folder, name and ".XML". Unlike the search
                     ' by name, the name passed to the constructor is upper-cased here too.
-                    Device = New Asap3Device(UCase(mpbtM6BBMe.GetDevice_Path_DaStringa(CurrentDeviceName) & "\" & CurrentDeviceName & ".XML"), CurrentDeviceName, _
-                                             WK1tjMD4d0(0).ECTCommObj)
+                    Device = New Asap3Device(UCase(DeviceSession.AppContext.SharedData.GetDevice_Path_DaStringa(CurrentDeviceName) & "\" & CurrentDeviceName & ".XML"), CurrentDeviceName, _
+                                             DeviceSession.AppContext.CommChannels(0).ECTCommObj)
                     Exit For
                 Next
             End If
@@ -227,7 +227,7 @@ Partial Module AsapDataSync
         'The device is loaded only the first time.
         If Device.fullydefined = False Then
             Dim RealIndex As Integer
-            RealIndex = mpbtM6BBMe.GetDevice_MainIndex(Device.fullpath)
+            RealIndex = DeviceSession.AppContext.SharedData.GetDevice_MainIndex(Device.fullpath)
 
             Dim Device_Options As New System.Data.DataSet
             Dim CurrentDeviceIsEncrypted As Boolean = False
@@ -239,32 +239,32 @@ Partial Module AsapDataSync
 
             ' When the device XML cannot be read, nothing else is loaded and the function returns
             ' False unless the counters already match.
-            If mpbtM6BBMe.MyReadXML_device_MACRO(callerform, Q5EtSXRpGI, Device_Options, _
-                                                  RealIndex, ReadFlagA, 0, ReadFlagB, _
+            If DeviceSession.AppContext.SharedData.MyReadXML_device_MACRO(callerform, DeviceSession.AppContext.RemoteInterface, AppGlobals.IDDeviceToAlter, Device_Options, _
+                                                  DeviceSession.AppContext.SharedData.GetDevice_PathAndCompleteName(RealIndex), ReadFlagA, 0, ReadFlagB, _
                                                   ReadFlagC, 0, 0, True, CurrentDeviceIsEncrypted, _
                                                   OverwriteMacro, False) Then
 
-                CurrentDeviceName = mpbtM6BBMe.GetDevice_BaseName(RealIndex)
+                CurrentDeviceName = DeviceSession.AppContext.SharedData.GetDevice_BaseName(RealIndex)
                 ' The map entry is created once per base name, so the lookups below never miss the
                 ' key.
-                If Not WK1tjMD4d0(0).ECTCommObj.DevIDVAR.ContainsKey(CurrentDeviceName) Then
-                    Dim newDevIDData As New DeviceMapClass()
-                    WK1tjMD4d0(0).ECTCommObj.DevIDVAR.Add(CurrentDeviceName, newDevIDData)
-                    WK1tjMD4d0(0).ECTCommObj.DevIDVAR(CurrentDeviceName).StaticTableStartAddress.Initialize()
+                If Not DeviceSession.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.ContainsKey(CurrentDeviceName) Then
+                    Dim newDevIDData As New CalneZa.DeviceMapClass()
+                    DeviceSession.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Add(CurrentDeviceName, newDevIDData)
+                    DeviceSession.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(CurrentDeviceName).StaticTableStartAddress.Initialize()
                 End If
 
                 Device.deviceIsEncrypted = CurrentDeviceIsEncrypted
 
                 Dim msg_abort As Boolean
-                DeviceProperties.GetMainDevicePropertiesByDeviceIndex(mpbtM6BBMe, WK1tjMD4d0(0).ECTCommObj, Dw41GI4Tq7, CcD1kg3qHO, msg_abort, True, _
+                DeviceProperties.GetMainDevicePropertiesByDeviceIndex(DeviceSession.AppContext.SharedData, DeviceSession.AppContext.CommChannels(0).ECTCommObj, Dw41GI4Tq7, DeviceSession.AppContext.blockLayout, msg_abort, True, _
                                                                       True, Device_Options, CurrentDeviceIsEncrypted, CurrentDeviceName, RealIndex)
                 If GHf1rMc6PI(CurrentDeviceName) = -1 Then
-                    ReF1H5csNT(CurrentDeviceName, WK1tjMD4d0(0).ECTCommObj.DevIDVAR(CurrentDeviceName).AnswerBaseCANId_Application)
+                    ReF1H5csNT(CurrentDeviceName, DeviceSession.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(CurrentDeviceName).AnswerBaseCANId_Application)
                 End If
                 ' The start address is read only when the stored one is not valid yet. The load is
                 ' counted below only if it ends up valid.
-                If Not WK1tjMD4d0(0).ECTCommObj.DevIDVAR(CurrentDeviceName).StaticTableStartAddress.IsOK() Then
-                    WK1tjMD4d0(0).ECTCommObj.DevIDVAR(CurrentDeviceName).StaticTableStartAddress = WK1tjMD4d0(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(CcD1kg3qHO, CurrentDeviceName, True)
+                If Not DeviceSession.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(CurrentDeviceName).StaticTableStartAddress.IsOK() Then
+                    DeviceSession.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(CurrentDeviceName).StaticTableStartAddress = DeviceSession.AppContext.CommChannels(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(DeviceSession.AppContext.blockLayout, CurrentDeviceName, True)
                 End If
 
                 ' Their values after the loads decide, below, whether this device counts as
@@ -274,8 +274,8 @@ Partial Module AsapDataSync
 
                 LoadChannels(Device_Options, CurrentDeviceName, CurrentIndex, RealCardIndex)
 
-                ' Calibrations are loaded only when sbntYvwyVn is 1; channels are always loaded.
-                If sbntYvwyVn = 1 Then
+                ' Calibrations are loaded only when GlobalVariables.CalibrationEnabled is 1; channels are always loaded.
+                If GlobalVariables.CalibrationEnabled = 1 Then
                     LoadCalibrations(callerform, Device_Options, CurrentDeviceName, CurrentIndex, RealCardIndex)
                 End If
 
@@ -284,7 +284,7 @@ Partial Module AsapDataSync
                 ' index was produced and RealCardIndex stayed True. Otherwise the function returns
                 ' False, and a later call repeats the load only if Device.fullydefined is still
                 ' False.
-                If WK1tjMD4d0(0).ECTCommObj.DevIDVAR(CurrentDeviceName).StaticTableStartAddress.IsOK() And _
+                If DeviceSession.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(CurrentDeviceName).StaticTableStartAddress.IsOK() And _
                     CurrentIndex > 0 And RealCardIndex Then
                     _loadedDeviceCount += 1
                 End If
@@ -345,9 +345,9 @@ Partial Module AsapDataSync
             ' ShowTimeColumn is always 1, so the Time column is always added first.
             Dim columTimeStamp As New DevComponents.DotNetBar.SuperGrid.GridColumn("Time")
             If isReadAuthorization Then
-                columTimeStamp.HeaderText = lhq1uqtNXb("frmWinEditor", "ASAP3_READTIME", Nothing)
+                columTimeStamp.HeaderText = DeviceSession.AppContext.Lng("frmWinEditor", "ASAP3_READTIME", Nothing)
             Else
-                columTimeStamp.HeaderText = lhq1uqtNXb("frmWinEditor", "ASAP3_WRITETIME", Nothing)
+                columTimeStamp.HeaderText = DeviceSession.AppContext.Lng("frmWinEditor", "ASAP3_WRITETIME", Nothing)
             End If
             columTimeStamp.FillWeight = 35
             columTimeStamp.AutoSizeMode = DevComponents.DotNetBar.SuperGrid.ColumnAutoSizeMode.AllCells
@@ -355,25 +355,25 @@ Partial Module AsapDataSync
         End If
 
         Dim columName As New DevComponents.DotNetBar.SuperGrid.GridColumn("Name")
-        columName.HeaderText = lhq1uqtNXb("frmWinEditor", "ASAP3_VARIABLENAME", Nothing)
+        columName.HeaderText = DeviceSession.AppContext.Lng("frmWinEditor", "ASAP3_VARIABLENAME", Nothing)
         columName.FillWeight = 40
         columName.AutoSizeMode = DevComponents.DotNetBar.SuperGrid.ColumnAutoSizeMode.AllCells
         dataGridTree.PrimaryGrid.Columns.Add(columName)
 
         Dim columValue As New DevComponents.DotNetBar.SuperGrid.GridColumn("Value")
-        columValue.HeaderText = lhq1uqtNXb("frmWinEditor", "ASAP3_VARIABLEVALUE", Nothing)
+        columValue.HeaderText = DeviceSession.AppContext.Lng("frmWinEditor", "ASAP3_VARIABLEVALUE", Nothing)
         columValue.FillWeight = 20
         columValue.AutoSizeMode = DevComponents.DotNetBar.SuperGrid.ColumnAutoSizeMode.AllCells
         dataGridTree.PrimaryGrid.Columns.Add(columValue)
 
         Dim columUnit As New DevComponents.DotNetBar.SuperGrid.GridColumn("Unit")
-        columUnit.HeaderText = lhq1uqtNXb("frmWinEditor", "ASAP3_VARIABLEUNIT", Nothing)
+        columUnit.HeaderText = DeviceSession.AppContext.Lng("frmWinEditor", "ASAP3_VARIABLEUNIT", Nothing)
         columUnit.FillWeight = 10
         columUnit.AutoSizeMode = DevComponents.DotNetBar.SuperGrid.ColumnAutoSizeMode.AllCells
         dataGridTree.PrimaryGrid.Columns.Add(columUnit)
 
         Dim columEmulatorLUN As New DevComponents.DotNetBar.SuperGrid.GridColumn("Emulator_LUN")
-        columEmulatorLUN.HeaderText = lhq1uqtNXb("frmWinEditor", "ASAP3_EMULATORLUN", Nothing)
+        columEmulatorLUN.HeaderText = DeviceSession.AppContext.Lng("frmWinEditor", "ASAP3_EMULATORLUN", Nothing)
         columEmulatorLUN.FillWeight = 30
         columEmulatorLUN.AutoSizeMode = DevComponents.DotNetBar.SuperGrid.ColumnAutoSizeMode.AllCells
         dataGridTree.PrimaryGrid.Columns.Add(columEmulatorLUN)
@@ -410,9 +410,9 @@ Partial Module AsapDataSync
         If ShowTimeColumn <> 0 Then
             Dim columTimeStamp As New DevComponents.DotNetBar.SuperGrid.GridColumn("Time")
             If isReadAuthorization Then
-                columTimeStamp.HeaderText = lhq1uqtNXb("frmWinEditor", "ASAP3_READTIME", Nothing)
+                columTimeStamp.HeaderText = DeviceSession.AppContext.Lng("frmWinEditor", "ASAP3_READTIME", Nothing)
             Else
-                columTimeStamp.HeaderText = lhq1uqtNXb("frmWinEditor", "ASAP3_WRITETIME", Nothing)
+                columTimeStamp.HeaderText = DeviceSession.AppContext.Lng("frmWinEditor", "ASAP3_WRITETIME", Nothing)
             End If
             columTimeStamp.FillWeight = 35
             columTimeStamp.AutoSizeMode = DevComponents.DotNetBar.SuperGrid.ColumnAutoSizeMode.AllCells
@@ -420,13 +420,13 @@ Partial Module AsapDataSync
         End If
 
         Dim columName As New DevComponents.DotNetBar.SuperGrid.GridColumn("Name")
-        columName.HeaderText = lhq1uqtNXb("frmWinEditor", "ASAP3_VARIABLENAME", Nothing)
+        columName.HeaderText = DeviceSession.AppContext.Lng("frmWinEditor", "ASAP3_VARIABLENAME", Nothing)
         columName.FillWeight = 40
         columName.AutoSizeMode = DevComponents.DotNetBar.SuperGrid.ColumnAutoSizeMode.AllCells
         dataGridTree.PrimaryGrid.Columns.Add(columName)
 
         Dim columEmulatorLUN As New DevComponents.DotNetBar.SuperGrid.GridColumn("Emulator_LUN")
-        columEmulatorLUN.HeaderText = lhq1uqtNXb("frmWinEditor", "ASAP3_EMULATORLUN", Nothing)
+        columEmulatorLUN.HeaderText = DeviceSession.AppContext.Lng("frmWinEditor", "ASAP3_EMULATORLUN", Nothing)
         columEmulatorLUN.FillWeight = 30
         columEmulatorLUN.AutoSizeMode = DevComponents.DotNetBar.SuperGrid.ColumnAutoSizeMode.AllCells
         dataGridTree.PrimaryGrid.Columns.Add(columEmulatorLUN)

@@ -1,4 +1,5 @@
 Imports CalneZa
+Imports EvneZa = CalneZa.EvneZa
 Imports TalvaLor, DorroLio
 Imports Globals
 
@@ -76,7 +77,7 @@ Module AppHelpers
     End Function
     Public Function GetMenuItemByName(ByVal finestra As String, ByVal VoceMenu As String) As String
         Dim writable As Boolean = False
-        GetMenuItemByName = EvneZa.GetMenuItem(SessionState.MenuDataSet, "CmdOpenFile", SessionState.CurrentLanguage, finestra, VoceMenu, Nothing, writable)
+        GetMenuItemByName = EvneZa.GetMenuItem(DeviceSession.AppContext.LanguageDataSet, "CmdOpenFile", DeviceSession.AppContext.LanguageCode, finestra, VoceMenu, Nothing, writable)
     End Function
     ''' <summary>
     ''' For signed types, values in the upper half of the range are read as two's complement
@@ -154,8 +155,8 @@ Module AppHelpers
     End Function
     Public Function ConvertBinaryFromScaling(ByVal programingvalue As ULong, ByVal scaleFormulaRow As DtbScalingOrFormula, ByVal NumByteValue As Integer, ByVal IsSignedType As Boolean) As Double
         Dim retValue As Double
-        retValue = EvneZa.Bintoing_X(programingvalue, CDbl(scaleFormulaRow.G1), CDbl(scaleFormulaRow.O1), CDbl(scaleFormulaRow.G2), _
-                             CDbl(scaleFormulaRow.O2), NumByteValue, IsSignedType)
+        retValue = EvneZa.Bintoing_X(programingvalue, CDbl(scaleFormulaRow.scaling.G1), CDbl(scaleFormulaRow.scaling.O1), CDbl(scaleFormulaRow.scaling.G2), _
+                             CDbl(scaleFormulaRow.scaling.O2), NumByteValue, IsSignedType)
         Return retValue
     End Function
     ''' <summary>

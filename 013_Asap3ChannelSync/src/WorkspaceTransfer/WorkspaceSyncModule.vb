@@ -44,7 +44,7 @@ Module WorkspaceSyncModule
             .Rows.Clear()
             Dim drw As DataRow = .NewRow
             drw.Item("ID") = "Asap3"
-            drw.Item("OnLine") = IsConnected
+            drw.Item("OnLine") = av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV
             ' The state is stored as a number and turned back into a state by NumeroInWindowState
             ' on import.
             drw.Item("WindowState") = WindowStateInNumero(Asap3MainForm.WindowState)
@@ -66,12 +66,12 @@ Module WorkspaceSyncModule
             .Rows.Clear()
             ' At most one device row is written. With no device loaded, the table stays empty and
             ' import restores no device.
-            If deviceExplorer.LoadedDeviceCount > 0 Then
+            If Asap3ChannelSync.AsapDataSync.DeviceIndex > 0 Then
                 Try
                     Dim drw As DataRow = .NewRow
-                    Dim index As Integer = Asap3MainFormModule.DeviceLibrary.GetDevice_MainIndex(deviceExplorer.CurrentDevice.FullPathDeviceFileName)
-                    drw.Item("DeviceName") = Asap3MainFormModule.DeviceLibrary.GetDevice_BaseNameFromDeviceDatabaseIndex(index).ToUpper
-                    drw.Item("DeviceDescription") = PULISCI_STRINGA_PER_XML(Asap3MainFormModule.DeviceLibrary.GetDevice_Description(index))
+                    Dim index As Integer = DeviceSession.AppContext.SharedData.GetDevice_MainIndex(Asap3ChannelSync.AsapDataSync.Device.fullpath)
+                    drw.Item("DeviceName") = DeviceSession.AppContext.SharedData.GetDevice_BaseNameFromDeviceDatabaseIndex(index).ToUpper
+                    drw.Item("DeviceDescription") = PULISCI_STRINGA_PER_XML(DeviceSession.AppContext.SharedData.GetDevice_Description(index))
                     .Rows.Add(drw)
                 Catch ex As Exception
                     ' A failed lookup drops the device row, but the file is still written.
@@ -83,7 +83,7 @@ Module WorkspaceSyncModule
         Dim bErr As Boolean
         ' WriteSchema keeps the column types for the read back. The file is written with code page
         ' 1252.
-        Call Asap3MainFormModule.DeviceLibrary.MyWriteXML_general(Asap3MainFormModule.CallerInfo, dgTMP, uvPath, System.Data.XmlWriteMode.WriteSchema, bErr, 1252)
+        Call DeviceSession.AppContext.SharedData.MyWriteXML_general(DeviceSession.AppContext.RemoteInterface, dgTMP, uvPath, System.Data.XmlWriteMode.WriteSchema, bErr, 1252)
         dgTMP.Dispose()
     End Sub
 
@@ -96,9 +96,9 @@ Module WorkspaceSyncModule
         If Not System.IO.File.Exists(uvPath) Then Exit Sub
         ' The device list is loaded before the file is read, so it is in place before devices are
         ' restored.
-        Asap3MainFormModule.DeviceLibrary.LoadDeviceList(Asap3MainForm, Asap3MainFormModule.CallerInfo, Asap3MainFormModule.LanguageId, DeviceListModule.GetDeviceListFile(), False, True, False)
+        DeviceSession.AppContext.SharedData.LoadDeviceList(Asap3MainForm, DeviceSession.AppContext.RemoteInterface, AppGlobals.IDDeviceToAlter, Asap3.ClsWindowMessaging.ManagerName, False, True, False)
         Dim dgTMP As New DataSet
-        If Asap3MainFormModule.DeviceLibrary.MyReadXML_general(Asap3MainFormModule.CallerInfo, Asap3MainFormModule.LanguageId, dgTMP, uvPath, bErr, bWar) Then
+        If DeviceSession.AppContext.SharedData.MyReadXML_general(DeviceSession.AppContext.RemoteInterface, AppGlobals.IDDeviceToAlter, dgTMP, uvPath, bErr, bWar) Then
             Try
                 '-----------------------------------TOOLS
                 If dgTMP.Tables.Contains("Tools") AndAlso dgTMP.Tables("Tools").Rows.Count > 0 Then
@@ -107,13 +107,13 @@ Module WorkspaceSyncModule
                             If CStr(drw("ID")) = "Asap3" Then
                                 ' The error count is reset and the line enabled in both branches.
                                 ' The tool window is hidden only if the connection succeeded.
-                                If Not IsConnected Then
+                                If Not av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV Then
                                     Asap3MainForm.StatoSemaforoComunicazione(1)
-                                    ConnectCommunication(Asap3MainForm, False)
+                                    av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.ri7ZnxIV85(Asap3MainForm, False)
                                     Asap3MainFormModule.CommunicationErrorCount = 0
                                     Asap3MainForm.CommunicationLineEnabled = True
-                                    If IsConnected Then
-                                        SetToolWindowVisible(False)
+                                    If av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.RYWZSGJcCV Then
+                                        av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.SetToolWindowVisible(False)
                                     End If
                                 Else
                                     Asap3MainFormModule.CommunicationErrorCount = 0
@@ -132,7 +132,7 @@ Module WorkspaceSyncModule
                         Next
                     End With
                 End If
-                Dim nomefiledevice As String = EvneZa.GET_Directory_Data_ECT("") & "\USER\" & Asap3MainFormModule.CurrentUserName & ".USR"
+                Dim nomefiledevice As String = EvneZa.GET_Directory_Data_ECT("") & "\USER\" & AppGlobals.CodiceFlussoVB & ".USR"
                 If Right(nomefiledevice, 1) = "\" Then nomefiledevice = Microsoft.VisualBasic.Left(nomefiledevice, Len(nomefiledevice) - 1)
                 '-----------------------------------DEVICES
                 If dgTMP.Tables.Contains("Asap3Contents") AndAlso dgTMP.Tables("Asap3Contents").Rows.Count > 0 Then
@@ -143,7 +143,7 @@ Module WorkspaceSyncModule
                             Dim name As String = drw("DeviceName")
                             Dim descrizione As String = drw("DeviceDescription")
 
-                            deviceExplorer.RestoreDevice(Asap3MainForm, name, descrizione)
+                            Asap3ChannelSync.AsapDataSync.StartSession(Asap3MainForm, name, descrizione)
                         Next
                     End With
                 End If
