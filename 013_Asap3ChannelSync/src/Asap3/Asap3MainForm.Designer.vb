@@ -115,7 +115,7 @@ Partial Class Asap3MainForm
         '
         Me.StartWithCurrentDeviceButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text
         Me.StartWithCurrentDeviceButton.Enabled = False
-        Me.StartWithCurrentDeviceButton.Image = CType(resources.GetObject("StartWithCurrentDeviceButton.Image"), System.Drawing.Image)
+        If GetType(Asap3MainForm).Assembly.GetManifestResourceInfo(resources.BaseName & ".resources") IsNot Nothing Then Me.StartWithCurrentDeviceButton.Image = CType(resources.GetObject("StartWithCurrentDeviceButton.Image"), System.Drawing.Image)
         Me.StartWithCurrentDeviceButton.ImageTransparentColor = System.Drawing.Color.Magenta
         Me.StartWithCurrentDeviceButton.Name = "StartWithCurrentDeviceButton"
         Me.StartWithCurrentDeviceButton.Size = New System.Drawing.Size(109, 22)
@@ -125,7 +125,7 @@ Partial Class Asap3MainForm
         '
         Me.SelectDeviceAndStartButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text
         Me.SelectDeviceAndStartButton.Enabled = False
-        Me.SelectDeviceAndStartButton.Image = CType(resources.GetObject("SelectDeviceAndStartButton.Image"), System.Drawing.Image)
+        If GetType(Asap3MainForm).Assembly.GetManifestResourceInfo(resources.BaseName & ".resources") IsNot Nothing Then Me.SelectDeviceAndStartButton.Image = CType(resources.GetObject("SelectDeviceAndStartButton.Image"), System.Drawing.Image)
         Me.SelectDeviceAndStartButton.ImageTransparentColor = System.Drawing.Color.Magenta
         Me.SelectDeviceAndStartButton.Name = "SelectDeviceAndStartButton"
         Me.SelectDeviceAndStartButton.Size = New System.Drawing.Size(127, 22)
@@ -135,7 +135,7 @@ Partial Class Asap3MainForm
         '
         Me.StopButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text
         Me.StopButton.Enabled = False
-        Me.StopButton.Image = CType(resources.GetObject("StopButton.Image"), System.Drawing.Image)
+        If GetType(Asap3MainForm).Assembly.GetManifestResourceInfo(resources.BaseName & ".resources") IsNot Nothing Then Me.StopButton.Image = CType(resources.GetObject("StopButton.Image"), System.Drawing.Image)
         Me.StopButton.ImageTransparentColor = System.Drawing.Color.Magenta
         Me.StopButton.Name = "StopButton"
         Me.StopButton.Size = New System.Drawing.Size(34, 22)
@@ -187,7 +187,7 @@ Partial Class Asap3MainForm
         Me.Controls.Add(Me.MainBarLayout)
         Me.Controls.Add(Me.MainPanel)
         Me.Controls.Add(Me.MainStatusStrip)
-        Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        If GetType(Asap3MainForm).Assembly.GetManifestResourceInfo(resources.BaseName & ".resources") IsNot Nothing Then Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.MinimumSize = New System.Drawing.Size(450, 450)
         Me.Name = "Asap3MainForm"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen

@@ -138,7 +138,7 @@ Partial Class ListContainer
         Me.ClientSize = New System.Drawing.Size(525, 311)
         Me.Controls.Add(Me.ListaG)
         Me.Controls.Add(Me.TableLayoutPanel1)
-        Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        If GetType(ListContainer).Assembly.GetManifestResourceInfo(resources.BaseName & ".resources") IsNot Nothing Then Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.MinimumSize = New System.Drawing.Size(532, 344)
