@@ -28,7 +28,8 @@ Module AppGlobals
         Dim data As DorroLio.EvmeLor = DeviceSession.AppContext.SharedData
         Dim iface = DeviceSession.AppContext.RemoteInterface
         If GeneralSettingsData Is Nothing Then GeneralSettingsData = New ECTGPSettings(Environment.SpecialFolder.ApplicationData, My.Application.Info.AssemblyName)
-        Asap3ClassLibrary.Asap3Shared.ASAP3CommunicationMode = If(Val(data.Carica_Settaggi(iface, IDDeviceToAlter, CodiceFlussoVB, "ASAP3", "Type")) = 0, Asap3ClassLibrary.Asap3Shared.transport.RS232, Asap3ClassLibrary.Asap3Shared.transport.TCPIP)
+        ' TCP (1) unless the serial port (0) was chosen.
+        Asap3ClassLibrary.Asap3Shared.ASAP3CommunicationMode = If(data.Carica_Settaggi(iface, IDDeviceToAlter, CodiceFlussoVB, "ASAP3", "Type").Trim = "0", Asap3ClassLibrary.Asap3Shared.transport.RS232, Asap3ClassLibrary.Asap3Shared.transport.TCPIP)
         TCPPort = CInt(Val(data.Carica_Settaggi(iface, IDDeviceToAlter, CodiceFlussoVB, "ASAP3", "Port")))
         If TCPPort < 1024 Or TCPPort > 49151 Then TCPPort = 22222
         GlobalVariables.CalibrationEnabled = CInt(Val(data.Carica_Settaggi(iface, IDDeviceToAlter, CodiceFlussoVB, "ASAP3", "CalibrationEnabled")))

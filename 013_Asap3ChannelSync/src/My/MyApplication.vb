@@ -10,6 +10,9 @@ Namespace My
         Protected Overrides Sub OnCreateMainForm()
             Asap3MainFormModule.Start(CommandLineArgs)
             Me.MainForm = My.Forms.Asap3MainForm
+            ' The live grids of the channels and calibrations fill the window's panel.
+            DeviceSession.AppContext.GridHostPanel = My.Forms.Asap3MainForm.MainPanel
+            Asap3ChannelSync.AsapDataSync.BuildLayoutWithWaitCursor()
         End Sub
     End Class
 End Namespace
