@@ -634,14 +634,14 @@ Partial Public Class EvmeLor
             ' The cache takes the timestamp the server reports, with the encryption flags set
             ' to False. A failed write leaves the cache entry as it was.
             If MyRemotableInterface.MyWriteXML_general(db, XMLFileName, NewTimeDate, xmlwm, IsLocked, MyEncoding) Then
-                _datasetCache.SetDataset(XMLFileName, True, False, db, NewTimeDate, 1, False, False, 0, 0, False, False)
+                _datasetCache.SetDataset(CleanMultiDeviceSuffix(XMLFileName), True, False, db, NewTimeDate, 1, False, False, 0, 0, False, False)
             End If
         Else
             If _localXmlHandler.MyWriteXML_general_NOSERVER(db, XMLFileName, xmlwm, IsLocked, MyEncoding) Then
                 ' The timestamp is read from disk after the write, so the next
-                ' MyReadXML_general sees equal dates and uses the cache.
+                ' MyReadXML_general sees equal dates and uses the cache (kept under the name it reads).
                 NewTimeDate = FileDateTime(XMLFileName)
-                _datasetCache.SetDataset(XMLFileName, True, False, db, NewTimeDate, 1, False, False, 0, 0, False, False)
+                _datasetCache.SetDataset(CleanMultiDeviceSuffix(XMLFileName), True, False, db, NewTimeDate, 1, False, False, 0, 0, False, False)
             End If
         End If
 

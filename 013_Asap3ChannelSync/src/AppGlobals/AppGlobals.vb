@@ -11,7 +11,7 @@ Module AppGlobals
     Public SerialPortsEnabled As Boolean = True
     ''' <summary>The settings database's user (the profile) and whether the device files may be changed.</summary>
     Public CodiceFlussoVB As String = "DEFAULT"
-    Public IDDeviceToAlter As DorroLio.EvmeLor.AlterDeviceEnum = DorroLio.EvmeLor.AlterDeviceEnum.DoNotAlterDevice
+    Public IDDeviceToAlter As DorroLio.EvmeLor.AlterDeviceEnum = DorroLio.EvmeLor.AlterDeviceEnum.CanAlterDevice
     Public GeneralSettingsData As ECTGPSettings
 
     ''' <summary>present(n) is True for each COMn port of this machine.</summary>

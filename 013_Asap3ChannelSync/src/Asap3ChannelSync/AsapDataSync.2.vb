@@ -120,9 +120,7 @@ Namespace Asap3ChannelSync
                 End If
             End If
         End Sub
-        Public Sub StartSession(ByVal ownerForm As System.Windows.Forms.Form, ByVal deviceName As String, ByVal description As String)
-            CheckIntervalTicks = 1000
-            IsReceiving = False
+        Friend Sub CreateSessionData()
             ' The dictionaries and LUN list are created before authorization and device loading.
             ' ClearSlots and SnapshotLuns therefore have objects to work on in every session.
             LoopReadChannels = New Dictionary(Of String, AsapValueEntry)
@@ -135,6 +133,39 @@ Namespace Asap3ChannelSync
             End If
 
             _emulatorLuns = New List(Of Asap3EmulatorLUN)
+        End Sub
+        Friend Sub StartListening()
+            ' The server name is set before either listener starts, so it is in place
+            ' for the first command.
+            Asap3Shared.SetServerName("ECT", My.Application.Info.Version.ToString)
+
+            If Asap3Shared.ASAP3CommunicationMode = Asap3Shared.transport.TCPIP Then
+                TcpWorker = New System.ComponentModel.BackgroundWorker
+                AddHandler TcpWorker.DoWork, AddressOf RunTcpListener
+                AddHandler TcpWorker.RunWorkerCompleted, AddressOf OnPrimaryWorkerCompleted
+                TcpWorker.WorkerReportsProgress = True
+                TcpWorker.WorkerSupportsCancellation = True
+
+                TcpWorker.RunWorkerAsync()
+
+            ElseIf Asap3Shared.ASAP3CommunicationMode = Asap3Shared.transport.RS232 Then
+                SerialWorker = New System.ComponentModel.BackgroundWorker
+                AddHandler SerialWorker.DoWork, AddressOf RunSerialListener
+                AddHandler SerialWorker.RunWorkerCompleted, AddressOf OnSecondaryWorkerCompleted
+                SerialWorker.WorkerReportsProgress = True
+                SerialWorker.WorkerSupportsCancellation = True
+                SerialWorker.RunWorkerAsync()
+
+            End If
+
+            ' IsSessionOpen is set once the device has loaded, whichever transport was
+            ' configured.
+            IsSessionOpen = True
+        End Sub
+        Public Sub StartSession(ByVal ownerForm As System.Windows.Forms.Form, ByVal deviceName As String, ByVal description As String)
+            CheckIntervalTicks = 1000
+            IsReceiving = False
+            CreateSessionData()
 
             StartTickCount = My.Computer.Clock.TickCount
             ' Verify must run before IsAuthorized is read. Nothing device-related is loaded when
@@ -168,32 +199,7 @@ Namespace Asap3ChannelSync
                     'Fine lettura database
 
                     If EnsureDeviceLoaded(ownerForm) Then
-                        ' The server name is set before either listener starts, so it is in place
-                        ' for the first command.
-                        Asap3Shared.SetServerName("ECT", My.Application.Info.Version.ToString)
-
-                        If Asap3Shared.ASAP3CommunicationMode = Asap3Shared.transport.TCPIP Then
-                            TcpWorker = New System.ComponentModel.BackgroundWorker
-                            AddHandler TcpWorker.DoWork, AddressOf RunTcpListener
-                            AddHandler TcpWorker.RunWorkerCompleted, AddressOf OnPrimaryWorkerCompleted
-                            TcpWorker.WorkerReportsProgress = True
-                            TcpWorker.WorkerSupportsCancellation = True
-
-                            TcpWorker.RunWorkerAsync()
-
-                        ElseIf Asap3Shared.ASAP3CommunicationMode = Asap3Shared.transport.RS232 Then
-                            SerialWorker = New System.ComponentModel.BackgroundWorker
-                            AddHandler SerialWorker.DoWork, AddressOf RunSerialListener
-                            AddHandler SerialWorker.RunWorkerCompleted, AddressOf OnSecondaryWorkerCompleted
-                            SerialWorker.WorkerReportsProgress = True
-                            SerialWorker.WorkerSupportsCancellation = True
-                            SerialWorker.RunWorkerAsync()
-
-                        End If
-
-                        ' IsSessionOpen is set once the device has loaded, whichever transport was
-                        ' configured.
-                        IsSessionOpen = True
+                        StartListening()
 
                     Else
                         Utilities.AppHelpers.ShowDataSetMessage(ownerForm, DeviceSession.AppContext.LanguageDataSet, DeviceSession.AppContext.MessagesDataSet, DeviceSession.AppContext.LanguageCode, MsgBoxStyle.OkOnly, 500)

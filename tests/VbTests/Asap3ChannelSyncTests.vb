@@ -1,0 +1,159 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Text
+Imports Asap3ClassLibrary
+Imports CalneZa
+Imports TalvaLor
+Imports Xunit
+
+' The ASAP3 server ECTASAP3.exe (013) as its window joins it. Its start stays behind the interface
+' permission key, which grants nothing here: the tests check that refusal, then begin behind it,
+' with a device whose channel lives in the ECU stand-in's memory.
+<Collection("MainMenu")>
+Public Class Asap3ChannelSyncTests
+    Implements IDisposable
+
+    Private Const Dev As String = SyneBex.VirtualDeviceName_InterfacciaParallela
+    Private ReadOnly _data As String = Path.Combine(Path.GetTempPath(), "ECT-ASAP3-" & Guid.NewGuid().ToString("N").ToUpper())
+    Private ReadOnly _oldPath As Object = RegistryUtilityModule.GetJalriRiaSettingRegistryValue("Path")
+
+    Public Sub New()
+        Directory.CreateDirectory(Path.Combine(_data, "User", "DEFAULT.USR"))
+        Directory.CreateDirectory(Path.Combine(_data, "Templates"))
+        Dim root As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..")
+        File.Copy(Path.Combine(root, "011_DeviceAssignment", "data", "Templates", "Template.XDBX"), Path.Combine(_data, "Templates", "Template.XDBX"))
+        RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", _data)
+        Dim node As New ECTServerNode("127.0.0.1", False)
+        Assert.True(node.ECTCommObj.SCO_InitComunicazione("Asap3ChannelSyncTests"))
+        DeviceSession.AppContext.CommChannels = {node}
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        DeviceSession.AppContext.CommChannels(0).CloseCommunicationWithTheNode()
+        RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", If(_oldPath, ""))
+        Directory.Delete(_data, True)
+    End Sub
+
+    <Fact>
+    Public Sub PermissionKeyGrantsNoAsap3Session()
+        Assert.True(Authorization.AuthorizationCheck.Verify(True))
+        Assert.False(Authorization.AuthorizationCheck.IsAuthorized)
+        Assert.False(Authorization.AuthorizationCheck.AccessLevel)
+        Assert.False(AccessControl.PermissionStore.AllowsContinuousRun)
+    End Sub
+
+    <Fact>
+    Public Sub SettingsAreSavedAndReadBack()
+        ' As at the program's start.
+        AppGlobals.LoadSettings()
+        Using dialog As New Asap3.FrmSetCom()
+            dialog.Show()
+            dialog.tcptypeAsap.Checked = True
+            dialog.TCPPORTASAP.Text = "23456"
+            dialog.Gestione_frmSetCom_EXIT()
+        End Using
+        Asap3Shared.ASAP3CommunicationMode = Asap3Shared.transport.RS232
+        AppGlobals.TCPPort = 0
+        AppGlobals.LoadSettings()
+        Assert.Equal(Asap3Shared.transport.TCPIP, Asap3Shared.ASAP3CommunicationMode)
+        Assert.Equal(23456, AppGlobals.TCPPort)
+        ' A port outside 1024-49151 falls back to 22222.
+        Using dialog As New Asap3.FrmSetCom()
+            dialog.Show()
+            Assert.Equal("23456", dialog.TCPPORTASAP.Text)
+            dialog.serialcomtypeAsap.Checked = True
+            dialog.TCPPORTASAP.Text = "80"
+            dialog.Gestione_frmSetCom_EXIT()
+        End Using
+        AppGlobals.LoadSettings()
+        Assert.Equal(Asap3Shared.transport.RS232, Asap3Shared.ASAP3CommunicationMode)
+        Assert.Equal(22222, AppGlobals.TCPPort)
+    End Sub
+
+    Private Shared Function Word(ByVal w As Integer) As Byte()
+        Return {CByte((w >> 8) And 255), CByte(w And 255)}
+    End Function
+
+    Private Shared Function Text(ByVal s As String) As Byte()
+        Return Word(s.Length).Concat(Encoding.UTF8.GetBytes(If(s.Length Mod 2 = 1, s & " ", s))).ToArray()
+    End Function
+
+    Private Shared Function FloatAt(ByVal b() As Byte, ByVal i As Integer) As Single
+        Return BitConverter.ToSingle(b.Skip(i).Take(4).Reverse().ToArray(), 0)
+    End Function
+
+    Private Shared Function Exchange(ByVal client As Socket, ByVal command As Integer, ParamArray fields()() As Byte) As Byte()
+        Dim body() As Byte = Word(command).Concat(fields.SelectMany(Function(f) f)).ToArray()
+        client.Send(Word(body.Length + 4).Concat(body).Concat(Word(0)).ToArray())
+        Dim reply(65535) As Byte
+        Dim n As Integer = client.Receive(reply)
+        Assert.Equal(command, reply(2) * 256 + reply(3))
+        Return reply.Take(n).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' Behind the key: a client on the server's TCP port reads a channel of the device from the ECU,
+    ''' writes it and reads it back; the live grids show what was read and written.
+    ''' </summary>
+    <Fact>
+    Public Sub TcpClientGetsTheDeviceValuesFromTheServer()
+        Dim ecu As SyneBex = DeviceSession.AppContext.CommChannels(0).ECTCommObj
+        Dim device As New Asap3Device("", Dev, ecu)
+        ' As LoadChannels defines it: 2 bytes unsigned at 0x3600, value = raw * 0.5 - 10.
+        device.channelsDictionary.Add("RPM", New Asap3Channel("RPM", "rpm", &H3600UL, 2, 2, False, False, 0.5, -10, 0, 1, -10, 32757.5F, 0.5F, "0.0"))
+        ecu.WriteCAN_numero_versioni(Dev, &H3600UL, 300, 2, ecu.DevIDVAR(Dev).LSBMSB)
+        Asap3ChannelSync.AsapDataSync.Device = device
+        DeviceSession.AppContext.GridHostPanel = New Panel With {.Width = 800, .Height = 600}
+        Asap3ChannelSync.AsapDataSync.BuildLayout()
+        Asap3ChannelSync.AsapDataSync.CreateSessionData()
+        ' The key's periodic re-check would end the session at once; it is put off for this test.
+        Asap3ChannelSync.AsapDataSync.CheckIntervalTicks = 600000
+        Asap3ChannelSync.AsapDataSync.LastCheckTick = My.Computer.Clock.TickCount
+        Dim free As New TcpListener(IPAddress.Loopback, 0)
+        free.Start()
+        AppGlobals.TCPPort = CType(free.LocalEndpoint, IPEndPoint).Port
+        free.Stop()
+        Asap3Shared.ASAP3CommunicationMode = Asap3Shared.transport.TCPIP
+        Asap3ChannelSync.AsapDataSync.StartListening()
+        Try
+            Using client As New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp) With {.ReceiveTimeout = 5000}
+                Dim connected As Boolean = False
+                For i As Integer = 1 To 50
+                    Try
+                        client.Connect(IPAddress.Loopback, AppGlobals.TCPPort)
+                        connected = True
+                        Exit For
+                    Catch ex As SocketException
+                        Threading.Thread.Sleep(100)
+                    End Try
+                Next
+                Assert.True(connected)
+                Exchange(client, Asap3Shared.INIT_COMMAND)
+                Dim identify() As Byte = Exchange(client, Asap3Shared.IDENTIFY_COMAMND, Word(0), Text("AUSY"))
+                Assert.StartsWith("ECT ", Encoding.UTF8.GetString(identify, 10, identify(8) * 256 + identify(9)))
+                Dim lun As Byte() = Exchange(client, Asap3Shared.SELECT_DESCRIPTION_FILE_AND_BINARY_FILE_COMMAND, Text("ENGINE.A2L"), Text("ENGINE.HEX"), Word(0)).Skip(6).Take(2).ToArray()
+                Exchange(client, Asap3Shared.PARAMETER_FOR_VALUE_ACQUISITION_COMMAND, lun, Word(0), Word(1), Text("RPM"))
+                Assert.Equal(140.0F, FloatAt(Exchange(client, Asap3Shared.GET_ONLINE_VALUE_COMMAND), 8))
+                ' Writing needs the key's write right: refused, then granted (behind the key).
+                Dim refused() As Byte = Exchange(client, Asap3Shared.SET_PARAMETER_COMMAND, lun, Text("RPM"), BitConverter.GetBytes(50.0F).Reverse().ToArray())
+                Assert.Equal(10001, refused(6) * 256 + refused(7))
+                Authorization.AuthorizationCheck.AccessLevel = True
+                Exchange(client, Asap3Shared.SET_PARAMETER_COMMAND, lun, Text("RPM"), BitConverter.GetBytes(50.0F).Reverse().ToArray())
+                Assert.Equal(50.0F, FloatAt(Exchange(client, Asap3Shared.GET_PARAMETER_COMMAND, lun, Text("RPM")), 18))
+                ' An unknown command is acknowledged with a nonzero status.
+                Dim unknown() As Byte = Exchange(client, 77)
+                Assert.Equal(22102, unknown(4) * 256 + unknown(5))
+                Asap3ChannelSync.AsapDataSync.RefreshAsapGrids()
+                Dim read = DeviceSession.AppContext.GridReadChannels.PrimaryGrid.Rows.Cast(Of DevComponents.DotNetBar.SuperGrid.GridRow)().Single()
+                Assert.Equal("RPM", CStr(read.Cells("Name").Value))
+                Assert.Equal("50.0", CStr(read.Cells("Value").Value))
+                Dim written = DeviceSession.AppContext.GridWriteChannels.PrimaryGrid.Rows.Cast(Of DevComponents.DotNetBar.SuperGrid.GridRow)().Single()
+                Assert.Equal("50.0", CStr(written.Cells("Value").Value))
+            End Using
+        Finally
+            Authorization.AuthorizationCheck.AccessLevel = False
+            Asap3ChannelSync.AsapDataSync.StopCommunication()
+        End Try
+    End Sub
+End Class
