@@ -1,7 +1,7 @@
 Imports CalneZa
 
 ''' <summary>
-''' The start of ECTASAP3.exe, as the main menu runs it: ECTASAP3.exe /ONLINE /LINE&lt;n&gt;.
+''' The start of ECTASAP3.exe, as the main menu runs it: ECTASAP3.exe /ONLINE /LINE&lt;n&gt; [/DEBUGFILE].
 ''' </summary>
 Module Asap3MainFormModule
     Public CommunicationErrorCount As Integer
@@ -12,6 +12,9 @@ Module Asap3MainFormModule
                 DeviceSession.AppContext.blockLayout = True
                 ' The first pass of the window's timer connects the communication line.
                 av0hbOfCRpsLGqMeSia.ommGjnfDGtY43Y102EA.iOHZUdf7kk = 1
+            ElseIf arg.ToUpper = "/DEBUGFILE" Then
+                ' The suite's debug switch: the ASAP log (ECT_ASAPLogFile.log) and debug messages.
+                Asap3ChannelSync.AsapDataSync.IsReadOnly = True
             ElseIf arg.ToUpper.StartsWith("/LINE") Then
                 DeviceSession.AppContext.LineNumber = CInt(Val(arg.Substring(5)))
             End If
