@@ -99,11 +99,27 @@ Public Class Asap3ChannelSyncTests
     <Fact>
     Public Sub TcpClientGetsTheDeviceValuesFromTheServer()
         Dim ecu As SyneBex = DeviceSession.AppContext.CommChannels(0).ECTCommObj
-        Dim device As New Asap3Device("", Dev, ecu)
-        ' As LoadChannels defines it: 2 bytes unsigned at 0x3600, value = raw * 0.5 - 10.
-        device.channelsDictionary.Add("RPM", New Asap3Channel("RPM", "rpm", &H3600UL, 2, 2, False, False, 0.5, -10, 0, 1, -10, 32757.5F, 0.5F, "0.0"))
+        ' The device's channel RPM: entry 3 of the ECU's static table (at 0x4000) gives its address
+        ' 0x3600 and size 2; value = raw * 0.5 - 10.
+        Dim ds As New DataSet
+        ds.Tables.Add("Channels").Columns.AddRange({New DataColumn("ASAPName"), New DataColumn("TabAdr"), New DataColumn("Unit"), New DataColumn("Format"), New DataColumn("Type", GetType(Integer)),
+                                                    New DataColumn("signed", GetType(Boolean)), New DataColumn("ELFVarType", GetType(Integer)), New DataColumn("Channel_ScalingID")})
+        ds.Tables("Channels").Rows.Add("RPM", "3", "rpm", "0.0", 0, False, 0, "S1")
+        ds.Tables("Channels").Rows.Add("", "4", "", "", 0, False, 0, "S1")
+        ds.Tables.Add("CalibrationScalings").Columns.AddRange({New DataColumn("ID"), New DataColumn("G1", GetType(Double)), New DataColumn("O1", GetType(Double)), New DataColumn("G2", GetType(Double)), New DataColumn("O2", GetType(Double))})
+        ds.Tables("CalibrationScalings").Rows.Add("S1", 0.5, -10, 0, 1)
+        ecu.WriteCAN_numero_versioni(Dev, 0UL, &H4000UL, 4, False)
+        ecu.WriteCAN_numero_versioni(Dev, &H4012UL, &H3600UL, 4, ecu.DevIDVAR(Dev).LSBMSB)
+        ecu.WriteCAN_numero_versioni(Dev, &H4016UL, &H82UL, 1, ecu.DevIDVAR(Dev).LSBMSB)
         ecu.WriteCAN_numero_versioni(Dev, &H3600UL, 300, 2, ecu.DevIDVAR(Dev).LSBMSB)
-        Asap3ChannelSync.AsapDataSync.Device = device
+        Asap3ChannelSync.AsapDataSync.Device = New Asap3Device("", Dev, ecu)
+        DeviceSession.AppContext.blockLayout = True
+        Dim count As Integer = 0, resolved As Boolean = True
+        Asap3ChannelSync.AsapDataSync.LoadChannels(ds, Dev, count, resolved)
+        Assert.True(resolved)
+        Assert.Equal(1, count)
+        Assert.Equal(&H3600UL, Asap3ChannelSync.AsapDataSync.Device.channelsDictionary("RPM").Address)
+        Assert.Equal(2, Asap3ChannelSync.AsapDataSync.Device.channelsDictionary("RPM").Size)
         DeviceSession.AppContext.GridHostPanel = New Panel With {.Width = 800, .Height = 600}
         Asap3ChannelSync.AsapDataSync.BuildLayout()
         Asap3ChannelSync.AsapDataSync.CreateSessionData()
@@ -152,6 +168,7 @@ Public Class Asap3ChannelSyncTests
                 Assert.Equal("50.0", CStr(written.Cells("Value").Value))
             End Using
         Finally
+            ecu.WriteCAN_numero_versioni(Dev, 0UL, 0UL, 4, False)
             Authorization.AuthorizationCheck.AccessLevel = False
             Asap3ChannelSync.AsapDataSync.StopCommunication()
         End Try
