@@ -126,6 +126,9 @@ public class Asap3Tests : IDisposable
         Assert.Equal(0xFFFF, (ushort)WordAt(missing, 4));
         Assert.Equal(10, WordAt(missing, 6));
         Assert.Equal("Value name not found", Encoding.UTF8.GetString(missing, 10, WordAt(missing, 8)));
+        // Look-up tables: a name the device has not, and a map index no SELECT_LOOK_UP_TABLE gave.
+        Assert.Equal(10, WordAt(Exchange(Asap3Shared.SELECT_LOOK_UP_TABLE, true, Word(lun), Text("NOMAP")), 6));
+        Assert.Equal(6, WordAt(Exchange(Asap3Shared.GET_LOOK_UP_TABLE, true, Word(1)), 6));
         // Writing needs the caller's authorization.
         var refused = Exchange(Asap3Shared.SET_PARAMETER_COMMAND, false, Word(lun), Text("RPM"), Float(50f));
         Assert.Equal(10001, WordAt(refused, 6));
