@@ -133,8 +133,9 @@ Namespace DorroLio
         ''' <summary>
         ''' Checks the device's variables: each has a name unique in its table and an address that
         ''' reads as a number, and the scaling and group it names exist. The result is written into
-        ''' the device's ValidationResult and the device saved (modified). With an ELF read into elf,
-        ''' the addresses are those of the ELF. displayError shows the faults found.
+        ''' the device's ValidationResult and the device saved (modified). displayError shows the
+        ''' faults found. elf is not read here: the check of the addresses against an ELF is the ELF
+        ''' tools' (FrmELFSymbolsCheck).
         ''' </summary>
         Public Function SimpleDatabaseValidation(ByVal sharedVars As IxdeLioSharedVariablesClass, ByVal device As ECTDevice, ByVal elf As IxdeLio.ElfClass, ByRef displayError As Boolean, ByRef deviceToReload As Boolean, ByRef modified As Boolean) As Boolean
             Dim faults As New List(Of String)
