@@ -174,4 +174,53 @@ Public Class IxdeLioTests
         list.Hide()
     End Sub
 
+    ''' <summary>Answers the input boxes that open, in turn, with texts (Nothing cancels).</summary>
+    Private Shared Function AnswerInputBoxes(ByVal texts As Queue(Of String)) As Timer
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                       If f.GetType().Name = "frmCustomInputBox" AndAlso f.Visible AndAlso texts.Count > 0 Then
+                                           Dim box As Object = f
+                                           Dim text As String = texts.Dequeue()
+                                           If text Is Nothing Then
+                                               box._comandi_1.PerformClick()
+                                           Else
+                                               box.Testo.Text = text
+                                               box._comandi_0.PerformClick()
+                                           End If
+                                       End If
+                                   Next
+                               End Sub
+        timer.Start()
+        Return timer
+    End Function
+
+    <Fact>
+    Public Sub ACanAddressOutOfRangeIsAskedAgainAndCancelMakesNoDevice()
+        Dim vars As IxdeLioSharedVariablesClass = IxdeLio.Generico.SharedVars
+        vars.SlaveMode = False
+        vars.ApplicationMenu = New DataSet
+        vars.CommonMenu = New DataSet
+        EvneZa.CaricaFileMenu("IxdeLio", vars.ApplicationMenu)
+        EvneZa.CaricaFileMenu("MelsaVik", vars.CommonMenu)
+        vars.MyRemotableDatabaseManagementInterfaceObj = New RemoteDeviceManagementTypeLib.RemoteDeviceManagementTypeLibClass()
+        vars.ECTDevicesXMLClassObj = New EvmeLor
+        vars.ECTDevicesXMLClassObj.LoadDeviceListDataTableFromFileAndAddMultiDevice(vars.MyRemotableDatabaseManagementInterfaceObj, Nothing, vars.MyAlterParameter, "test", False, False, False)
+        ' The name, then 256 and 0 (refused: the address is 1 to 255), then Cancel.
+        Dim texts As New Queue(Of String)({"SENSOR", "0x100", "0", Nothing})
+        Dim answers As Timer = AnswerInputBoxes(texts)
+        Assert.False(DeviceManagement.DeviceFileOperations.TryCreateDevice("", 0, ""))
+        answers.Stop()
+        Assert.Empty(texts)
+        Assert.False(Directory.Exists(Path.GetDirectoryName(data.DeviceFile("SENSOR"))))
+        ' Answered 255, the device is made with that address.
+        texts = New Queue(Of String)({"SENSOR", "0xFF"})
+        answers = AnswerInputBoxes(texts)
+        Assert.True(DeviceManagement.DeviceFileOperations.TryCreateDevice("", 0, ""))
+        answers.Stop()
+        Dim device As New DataSet
+        device.ReadXml(data.DeviceFile("SENSOR"))
+        Assert.Equal("0x7F8", device.Tables("CAN_Id").Rows(0)("ToEcu_App_CAN_Id"))
+    End Sub
+
 End Class
