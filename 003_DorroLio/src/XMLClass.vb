@@ -132,7 +132,9 @@ Public Class XMLClass
                     If buffer_clear.Length > 63 Then
                         Dim stringaProv As String = ""
                         Try
-                            stringaProv = System.Text.Encoding.UTF8.GetString(buffer_clear, buffer_clear.Length - 63, 43)
+                            ' The tail holds the password and CRC comments, whose line ends differ (LF under Mono):
+                            ' the whole tail is searched for the password.
+                            stringaProv = System.Text.Encoding.UTF8.GetString(buffer_clear, buffer_clear.Length - 63, 63)
                             Dim a_Pav_inFile As String = ""
                             Try
                                 Call strmod.EstrapolaStringaFraDelimitatori(1, stringaProv, "<!--CP[", "]-->", a_Pav_inFile, 0, 0, False)
@@ -486,7 +488,9 @@ Public Class XMLClass
                             If file_read.Length > 63 Then
                                 Dim stringaProv As String = ""
                                 Try
-                                    stringaProv = System.Text.Encoding.UTF8.GetString(file_read, file_read.Length - 63, 43)
+                                    ' The tail holds the password and CRC comments, whose line ends differ (LF under Mono):
+                                    ' the whole tail is searched for the password.
+                                    stringaProv = System.Text.Encoding.UTF8.GetString(file_read, file_read.Length - 63, 63)
                                     Dim a_Pav_inFile As String = ""
                                     Try
                                         Call strmod.EstrapolaStringaFraDelimitatori(1, stringaProv, "<!--CP[", "]-->", a_Pav_inFile, 0, 0, False)

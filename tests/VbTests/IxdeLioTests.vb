@@ -96,6 +96,22 @@ Public Class IxdeLioTests
         list.ReadXml(Path.Combine(data.DataDir, "DEVICE", "Devices.xml"))
         Dim gearbox As DataRow = list.Tables("Devices").Select("DeviceName = 'GEARBOX'")(0)
         Assert.True(CBool(gearbox("Encrypted")) And CBool(gearbox("CP")))
+        ' Unprotecting asks the password: a wrong one is asked again (then Cancel keeps the
+        ' protection); the right one gives the plain file back.
+        Dim devices As New EvmeLor
+        devices.LoadDeviceListDataTableFromFileAndAddMultiDevice(Nothing, Nothing, EvmeLor.AlterDeviceEnum.CanAlterDevice, "test", False, False, False)
+        Dim ds As New DataSet, locked, b1, b2, encrypted, withPassword As Boolean, message As String = ""
+        Dim texts As New Queue(Of String)({"wrong", Nothing})
+        Dim answers As Timer = AnswerInputBoxes(texts)
+        devices.MyRead_DEVICE_MACRO(Nothing, Nothing, EvmeLor.AlterDeviceEnum.CanAlterDevice, ds, data.DeviceFile("GEARBOX"), locked, b1, b2, message, False, encrypted, withPassword, True, False)
+        answers.Stop()
+        Assert.Empty(texts)
+        Assert.StartsWith("ENCRYPTED by EFILibCrypt.dll", File.ReadAllText(data.DeviceFile("GEARBOX")))
+        texts = New Queue(Of String)({"secret"})
+        answers = AnswerInputBoxes(texts)
+        devices.MyRead_DEVICE_MACRO(Nothing, Nothing, EvmeLor.AlterDeviceEnum.CanAlterDevice, ds, data.DeviceFile("GEARBOX"), locked, b1, b2, message, False, encrypted, withPassword, True, False)
+        answers.Stop()
+        Assert.StartsWith("<?xml", File.ReadAllText(data.DeviceFile("GEARBOX")))
     End Sub
 
     <Fact>
