@@ -180,6 +180,13 @@ Public Class SyneBex
         DLL = -1000
         CAUSA_INDETERMINATA = 100
         CHECKSUM_ERRATA = 101
+        ' The programmer's (017) names: an unknown cause, the network, and causes this client never
+        ' detects (serial port, locked PC, software dongle).
+        SCONOSCIUTO = CAUSA_INDETERMINATA
+        RETE = COMUNICAZIONE
+        PORTA_SERIALE = 102
+        PC_BLOCCATO = 103
+        SOFTDOG = 104
     End Enum
 
     ''' <summary>
@@ -4255,6 +4262,13 @@ Download_From_ECU_Memory_bytes_error:
 
         Return (XAStartAddress)
 
+    End Function
+
+    ''' <summary>
+    ''' The IEEE float of NByte bytes (4 or 8) in the 1-based Buffer, read as GeneralReadDataFromBuffer reads integers.
+    ''' </summary>
+    Public Function GeneralReadFloatDataFromBuffer(Buffer() As Byte, NByte As Integer, LSBMSB As Boolean, ByRef OkValue As Boolean) As Double
+        Return MathModule.GeneralReadFloatDataFromBuffer(Buffer.Skip(1).ToArray(), NByte, LSBMSB, OkValue)
     End Function
 
 End Class
