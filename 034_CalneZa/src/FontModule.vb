@@ -14,12 +14,17 @@ Public Module FontModule
     Function FontScale() As Single
 
         Dim hdcScreen As IntPtr
-        hdcScreen = Drawing.Graphics.FromHwnd(IntPtr.Zero).GetHdc()
+        Dim screen As Drawing.Graphics = Drawing.Graphics.FromHwnd(IntPtr.Zero)
+        hdcScreen = screen.GetHdc()
 
         Dim actual_Vertical_Resolution_in_pixel As Integer
         actual_Vertical_Resolution_in_pixel = GetDeviceCaps(hdcScreen, CInt(DeviceCap.VERTRES))
         Dim logical_Vertical_Resolution_in_pixel As Integer
         logical_Vertical_Resolution_in_pixel = GetDeviceCaps(hdcScreen, CInt(DeviceCap.DESKTOPVERTRES))
+
+        ' The screen's device context is given back before the Graphics goes.
+        screen.ReleaseHdc(hdcScreen)
+        screen.Dispose()
 
         FontScale = CSng(logical_Vertical_Resolution_in_pixel) / CSng(actual_Vertical_Resolution_in_pixel)
     End Function
