@@ -4,6 +4,7 @@
 # /etc/mono/registry, or $MONO_REGISTRY_PATH when set; HKCU under ~/.mono/registry).
 #   ECUCommServer: Class, FileName (the server program stand-in, Bin/ECUCommServer.exe), WinName
 #   ECUCommClient\ECTSettings: IP (this machine) and Path (the data folder, default the repository)
+# and makes the data folder's Common folder (files the tools share, such as the charting tool's default channel list).
 # Usage, after the build: bash stubs/setup-registry.sh [data folder]
 set -euo pipefail
 root="$(cd "$(dirname "$0")/.." && pwd)"
@@ -17,3 +18,4 @@ Microsoft.Win32.Registry.SetValue(server, \"WinName\", \"ECServer TCP/IP\");
 Microsoft.Win32.Registry.SetValue(client, \"IP\", \"127.0.0.1\");
 Microsoft.Win32.Registry.SetValue(client, \"Path\", @\"$data\");
 "
+mkdir -p "$data/Common"
