@@ -191,7 +191,9 @@ namespace ZentaRio
                     if (selectTimeRangeAndChannels)
                     {
                         TimeRangeSelector target = new TimeRangeSelector(Parte_in, PartIndex_in);
-                        if (target.ShowDialog(this) == DialogResult.OK)
+                        // Owned by the main window: owning it by the chart made the chart's window
+                        // before the main window was shown, outside it (Mono).
+                        if (target.ShowDialog(ownerform) == DialogResult.OK)
                         {
                             // The dialog's selected range is stored as this side's window: the
                             // minimum goes in cursorXValues and the maximum in cursorYValues. The
