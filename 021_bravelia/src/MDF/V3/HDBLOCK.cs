@@ -76,8 +76,8 @@ namespace bravelia.MDF.V3
     br.BaseStream.Position = dgPos;
     DGBLOCK dg = new DGBLOCK(this, br, references, byteOrder);
     references[dgPos] = dg;
-    DGBlocks.AddRange(dg.getDGBlocks());
-    dgPos = dg.Next;
+    DGBlocks.AddRange(dg.splitByRecordID());
+    dgPos = dg.nextDGBlockLink;
    }
    #endregion
    // The text links are read after the data groups have moved the stream position, so TXBLOCK must

@@ -179,7 +179,7 @@ namespace bravelia.MDF.V3 {
         public override string ToString() => Id;
     }
 
-    public sealed class TXBLOCK : BLOCKBASE {
+    public sealed partial class TXBLOCK : BLOCKBASE {
 
         /// <summary>
         /// A link of 0 means the block has no text, and Text stays empty. The reader is moved to
@@ -467,7 +467,7 @@ namespace bravelia.MDF.V3 {
         /// </summary>
         void IDependencyBlock.createDependencies(System.Collections.Generic.IDictionary<long, IMDFBlock> references) {
             for (int i = Dependencies.Count - 1; i >= 0; i--) {
-                if (!Dependencies[i].Resolve(references)) {
+                if (!Dependencies[i].createDependencies(references)) {
                     Dependencies.RemoveAt(i);
                 }
             }

@@ -1,0 +1,279 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Runtime.InteropServices;
+using System.Text;
+using bravelia.ASAP2;
+using bravelia.MDF;
+using bravelia.Helpers;
+using Xunit;
+
+public class BraveliaTests
+{
+    static readonly double[] Times = { 0.0, 0.1, 0.2 };
+    static readonly ushort[] Raw = { 100, 200, 300 };
+
+    static byte[] Text(string s, int size)
+    {
+        var b = new byte[size];
+        Encoding.ASCII.GetBytes(s, 0, s.Length, b, 0);
+        return b;
+    }
+
+    // Writes values at a position: byte[], string (ASCII), and numbers as their own type.
+    static void Put(BinaryWriter w, long pos, params object[] values)
+    {
+        w.BaseStream.Position = pos;
+        foreach (object v in values)
+        {
+            switch (v)
+            {
+                case byte[] b: w.Write(b); break;
+                case string s: w.Write(Encoding.ASCII.GetBytes(s)); break;
+                case byte x: w.Write(x); break;
+                case ushort x: w.Write(x); break;
+                case short x: w.Write(x); break;
+                case uint x: w.Write(x); break;
+                case int x: w.Write(x); break;
+                case ulong x: w.Write(x); break;
+                case long x: w.Write(x); break;
+                case double x: w.Write(x); break;
+            }
+        }
+    }
+
+    static void Records(BinaryWriter w, long pos, int first = 0, int count = 3)
+    {
+        w.BaseStream.Position = pos;
+        for (int i = first; i < first + count; i++) { w.Write(Times[i]); w.Write(Raw[i]); }
+    }
+
+    // MDF 3.30: a time channel (double) and "speed" (uint16 at byte 8, phys = 10 + 0.5 raw, rpm).
+    static string MakeMdf3()
+    {
+        string file = Path.Combine(Path.GetTempPath(), "bravelia_" + Guid.NewGuid().ToString("N") + ".mdf");
+        using (var w = new BinaryWriter(File.Create(file)))
+        {
+            Put(w, 0, "MDF     ", "3.30    ", "TEST    ", (ushort)0, (ushort)0, (ushort)330, (ushort)1252, new byte[32]);
+            Put(w, 64, "HD", (ushort)208, 272u, 0u, 0u, (ushort)1, "16:12:2026", "10:00:00", Text("Tester", 32), Text("ELVENO", 32), Text("Bench", 32), Text("Engine", 32), 0UL, (short)0, (ushort)0, new byte[32]);
+            Put(w, 272, "DG", (ushort)28, 0u, 300u, 0u, 900u, (ushort)1, (ushort)0, 0u);
+            Put(w, 300, "CG", (ushort)30, 0u, 330u, 0u, (ushort)0, (ushort)2, (ushort)10, (uint)Times.Length, 0u);
+            Put(w, 330, "CN", (ushort)228, 558u, 0u, 0u, 0u, 0u, (ushort)1, Text("time", 32), new byte[128], (ushort)0, (ushort)64, (ushort)3, (ushort)0, 0.0, 0.0, 0.0, 0u, 0u, (ushort)0);
+            Put(w, 558, "CN", (ushort)228, 0u, 786u, 0u, 0u, 0u, (ushort)0, Text("speed", 32), new byte[128], (ushort)64, (ushort)16, (ushort)0, (ushort)0, 0.0, 0.0, 0.0, 0u, 0u, (ushort)0);
+            Put(w, 786, "CC", (ushort)62, (ushort)1, 0.0, 200.0, Text("rpm", 20), (ushort)0, (ushort)2, 10.0, 0.5);
+            Records(w, 900);
+        }
+        return file;
+    }
+
+    // MDF 4.10 with the same channels, the data in one DT block, or split over a chain of two DL blocks.
+    static string MakeMdf4(bool chained)
+    {
+        string file = Path.Combine(Path.GetTempPath(), "bravelia_" + Guid.NewGuid().ToString("N") + ".mf4");
+        using (var w = new BinaryWriter(File.Create(file)))
+        {
+            Put(w, 0, "MDF     ", "4.10    ", "TEST    ", 0u, (ushort)410, new byte[34]);
+            Put(w, 64, "##HD", 0u, 104L, 6L, 168L, 0L, 0L, 0L, 0L, 0L, 0UL, (short)0, (short)0, (byte)0, (byte)0, (byte)0, (byte)0, 0.0, 0.0);
+            Put(w, 168, "##DG", 0u, 64L, 4L, 0L, 232L, 1000L, 0L, (byte)0, new byte[7]);
+            Put(w, 232, "##CG", 0u, 104L, 6L, 0L, 336L, 0L, 0L, 0L, 0L, 0UL, (ulong)Times.Length, (ushort)0, (ushort)0, 0u, 10u, 0u);
+            Put(w, 336, "##CN", 0u, 160L, 8L, 496L, 0L, 800L, 0L, 0L, 0L, 0L, 0L, (byte)2, (byte)1, (byte)4, (byte)0, 0u, 64u, 0u, 0u, (byte)0, (byte)0, (ushort)0, new byte[48]);
+            Put(w, 496, "##CN", 0u, 160L, 8L, 0L, 0L, 832L, 0L, 656L, 0L, 864L, 0L, (byte)0, (byte)0, (byte)0, (byte)0, 8u, 16u, 0u, 0u, (byte)0, (byte)0, (ushort)0, new byte[48]);
+            Put(w, 656, "##CC", 0u, 96L, 4L, 0L, 0L, 0L, 0L, (byte)1, (byte)0, (ushort)0, (ushort)0, (ushort)2, 0.0, 0.0, 10.0, 0.5);
+            Put(w, 800, "##TX", 0u, 32L, 0L, Text("time", 8));
+            Put(w, 832, "##TX", 0u, 32L, 0L, Text("speed", 8));
+            Put(w, 864, "##TX", 0u, 32L, 0L, Text("rpm", 8));
+            if (chained)
+            {
+                Put(w, 1000, "##DL", 0u, 56L, 2L, 1104L, 1056L, (byte)0, new byte[3], 1u, 0UL);
+                Put(w, 1056, "##DT", 0u, 44L, 0L);
+                Records(w, 1080, 0, 2);
+                Put(w, 1104, "##DL", 0u, 56L, 2L, 0L, 1160L, (byte)0, new byte[3], 1u, 0UL);
+                Put(w, 1160, "##DT", 0u, 34L, 0L);
+                Records(w, 1184, 2, 1);
+            }
+            else
+            {
+                Put(w, 1000, "##DT", 0u, 24L + 10 * Times.Length, 0L);
+                Records(w, 1024);
+            }
+        }
+        return file;
+    }
+
+    [Theory]
+    [InlineData(3, false)]
+    [InlineData(4, false)]
+    [InlineData(4, true)]
+    public void MdfLogReadsBackChannelValuesAndTimes(int version, bool chained)
+    {
+        string file = version == 3 ? MakeMdf3() : MakeMdf4(chained);
+        using (MDFReader mdf = MDFReader.open(file, null))
+        {
+            Assert.Equal(version == 3 ? MDFType.MDF3 : MDFType.MDF4, mdf.ID.Type);
+            Assert.Equal(0.2, mdf.getLength(), 6);
+            ICNBLOCK speed = mdf.OpenChannels.Find(c => c.Name == "speed");
+            Assert.Equal(ChannelType.Data, speed.ChannelType);
+            Assert.Equal("rpm", speed.Unit);
+
+            Assert.True(mdf.getRawData(0, 0.15, speed, out IList<RawDataRecord> raw, out DataLimits rawLimits));
+            Assert.Equal(2, raw.Count);
+            Assert.Equal(0.1, rawLimits.Max, 6);
+
+            uint[] count = { 10 };
+            IntPtr[] buffer = { Marshal.AllocHGlobal(DataPoint.Size * 10) };
+            try
+            {
+                Assert.True(mdf.getData(ValueObjectFormat.PhyValues, 0, mdf.getLength(), new[] { speed }, count, buffer, out _, out DataLimits[] values));
+                Assert.Equal(3u, count[0]);
+                for (int i = 0; i < 3; i++)
+                {
+                    Assert.Equal(Times[i], MDFReader.getDatafromMemory(buffer[0], i).X, 6);
+                    Assert.Equal(10 + 0.5 * Raw[i], MDFReader.getDatafromMemory(buffer[0], i).Y, 6);
+                }
+                Assert.Equal(160.0, values[0].Max, 6);
+            }
+            finally
+            {
+                Marshal.FreeHGlobal(buffer[0]);
+            }
+            if (version == 3)
+                Assert.Equal("Tester", ((bravelia.MDF.V3.HDBLOCK)mdf.Header).Author);
+        }
+    }
+
+    [Fact]
+    public void DamagedMdfHeaderIsRefused()
+    {
+        string file = MakeMdf3();
+        byte[] bytes = File.ReadAllBytes(file);
+        Encoding.ASCII.GetBytes("XYZ").CopyTo(bytes, 0);
+        File.WriteAllBytes(file, bytes);
+        Assert.Throws<InvalidDataException>(() => MDFReader.open(file, null));
+    }
+
+    // An A2L file with a MEASUREMENT and a CHARACTERISTIC on a linear conversion (phys = 0.5 raw + 10).
+    static string MakeA2l(string measurementLine)
+    {
+        string file = Path.Combine(Path.GetTempPath(), "bravelia_" + Guid.NewGuid().ToString("N") + ".a2l");
+        File.WriteAllText(file, string.Join("\n",
+            "ASAP2_VERSION 1 60",
+            "/begin PROJECT Engine \"Test project\"",
+            "  /begin MODULE ECU \"Engine ECU\"",
+            "    /begin MOD_PAR \"\" /end MOD_PAR",
+            "    /begin MOD_COMMON \"\" BYTE_ORDER MSB_LAST ALIGNMENT_BYTE 1 ALIGNMENT_WORD 2 /end MOD_COMMON",
+            "    /begin COMPU_METHOD CM_RPM \"\" LINEAR \"%6.1\" \"rpm\" COEFFS_LINEAR 0.5 10 /end COMPU_METHOD",
+            "    /begin RECORD_LAYOUT RL_UWORD FNC_VALUES 1 UWORD COLUMN_DIR DIRECT /end RECORD_LAYOUT",
+            measurementLine,
+            "    /begin CHARACTERISTIC IdleTarget \"Idle speed target\" VALUE 0x8000 RL_UWORD 0 CM_RPM 500 1500 /end CHARACTERISTIC",
+            "  /end MODULE",
+            "/end PROJECT"));
+        return file;
+    }
+
+    [Fact]
+    public void A2lMeasurementAndCharacteristicAreParsed()
+    {
+        string file = MakeA2l("    /begin MEASUREMENT EngineSpeed \"Engine speed\" UWORD CM_RPM 0 0 0 8000 ECU_ADDRESS 0x4000 /end MEASUREMENT");
+        var messages = new List<string>();
+        using (var parser = new A2LParser())
+        {
+            parser.ParserMessage += (s, e) => messages.Add(e.ToString());
+            Assert.True(parser.parse(file), string.Join("\n", messages));
+            Assert.Equal(0, parser.CountErrors);
+
+            A2LMEASUREMENT speed = parser.Project.MeasDict["EngineSpeed"];
+            Assert.Equal(DATA_TYPE.UWORD, speed.DataType);
+            Assert.Equal(0x4000u, speed.Address);
+            Assert.Equal(60.0, speed.RefCompuMethod.ToPhysical(100), 6);
+            Assert.Equal(100.0, speed.RefCompuMethod.ToRaw(DATA_TYPE.UWORD, 60), 6);
+
+            A2LRECORD_LAYOUT_REF idle = parser.Project.CharDict["IdleTarget"];
+            Assert.IsType<A2LCHARACTERISTIC>(idle);
+            Assert.Equal(0x8000u, idle.Address);
+            Assert.Equal(2, idle.getSize());
+            Assert.Equal(1500.0, idle.UpperLimit);
+            Assert.Equal("rpm", idle.RefCompuMethod.Unit);
+        }
+    }
+
+    [Fact]
+    public void A2lSyntaxErrorIsReportedWithItsLine()
+    {
+        // Line 8 has a word where the resolution (a number) belongs.
+        string file = MakeA2l("    /begin MEASUREMENT EngineSpeed \"Engine speed\" UWORD CM_RPM zero 0 0 8000 /end MEASUREMENT");
+        var errors = new List<ParserEventArgs>();
+        using (var parser = new A2LParser())
+        {
+            parser.ParserMessage += (s, e) => { if (e.Type == bravelia.Helpers.MessageType.Error) errors.Add(e); };
+            parser.parse(file);
+            Assert.Equal(1, parser.CountErrors);
+            Assert.Equal("EngineSpeed", errors[0].Node.Name);
+            Assert.Equal(8, errors[0].Node.StartLine + 1);
+        }
+    }
+
+    [Fact]
+    public void A2lFormulaConversionIsCompiledWithItsSystemConstant()
+    {
+        string file = Path.Combine(Path.GetTempPath(), "bravelia_" + Guid.NewGuid().ToString("N") + ".a2l");
+        File.WriteAllText(file, string.Join("\n",
+            "/begin PROJECT P \"\" /begin MODULE M \"\"",
+            "  /begin MOD_PAR \"\" SYSTEM_CONSTANT \"Gain\" \"2.5\" /end MOD_PAR",
+            "  /begin COMPU_METHOD CMF \"\" FORM \"%6.2\" \"V\"",
+            "    /begin FORMULA \"sqrt(X1)*$(Gain)\" FORMULA_INV \"X1*X1/($(Gain)*$(Gain))\" /end FORMULA",
+            "  /end COMPU_METHOD",
+            "  /begin MEASUREMENT M1 \"\" UWORD CMF 0 0 0 100 ECU_ADDRESS 0x100 /end MEASUREMENT",
+            "/end MODULE /end PROJECT"));
+        using (var parser = new A2LParser())
+        {
+            Assert.True(parser.parse(file));
+            Assert.Equal(0, parser.CountErrors);
+            A2LCOMPU_METHOD form = parser.Project.MeasDict["M1"].RefCompuMethod;
+            Assert.Equal(10.0, form.ToPhysical(16), 6);
+            Assert.Equal(16.0, form.ToRaw(DATA_TYPE.UWORD, 10), 6);
+        }
+    }
+
+    // MDF 4 with two channel groups in one data group told apart by a 1-byte record id (unsorted),
+    // the records zipped in a DZ block.
+    [Fact]
+    public void UnsortedZippedMdf4LogIsSplitByRecordId()
+    {
+        var records = new MemoryStream();
+        var r = new BinaryWriter(records);
+        r.Write((byte)1); r.Write(0.0); r.Write((ushort)100);
+        r.Write((byte)2); r.Write(0.05); r.Write((sbyte)-5);
+        r.Write((byte)1); r.Write(0.1); r.Write((ushort)200);
+        r.Write((byte)2); r.Write(0.15); r.Write((sbyte)7);
+        var zipped = new MemoryStream();
+        zipped.WriteByte(0x78); zipped.WriteByte(0x9C);
+        using (var deflate = new System.IO.Compression.DeflateStream(zipped, System.IO.Compression.CompressionMode.Compress, true))
+            deflate.Write(records.ToArray(), 0, (int)records.Length);
+
+        string file = Path.Combine(Path.GetTempPath(), "bravelia_" + Guid.NewGuid().ToString("N") + ".mf4");
+        using (var w = new BinaryWriter(File.Create(file)))
+        {
+            Put(w, 0, "MDF     ", "4.10    ", "TEST    ", 0u, (ushort)410, new byte[34]);
+            Put(w, 64, "##HD", 0u, 104L, 6L, 168L, 0L, 0L, 0L, 0L, 0L, 0UL, (short)0, (short)0, (byte)0, (byte)0, (byte)0, (byte)0, 0.0, 0.0);
+            Put(w, 168, "##DG", 0u, 64L, 4L, 0L, 232L, 1500L, 0L, (byte)1, new byte[7]);
+            Put(w, 232, "##CG", 0u, 104L, 6L, 1000L, 336L, 0L, 0L, 0L, 0L, 1UL, 2UL, (ushort)0, (ushort)0, 0u, 10u, 0u);
+            Put(w, 336, "##CN", 0u, 160L, 8L, 496L, 0L, 800L, 0L, 0L, 0L, 0L, 0L, (byte)2, (byte)1, (byte)4, (byte)0, 0u, 64u, 0u, 0u, (byte)0, (byte)0, (ushort)0, new byte[48]);
+            Put(w, 496, "##CN", 0u, 160L, 8L, 0L, 0L, 832L, 0L, 0L, 0L, 0L, 0L, (byte)0, (byte)0, (byte)0, (byte)0, 8u, 16u, 0u, 0u, (byte)0, (byte)0, (ushort)0, new byte[48]);
+            Put(w, 1000, "##CG", 0u, 104L, 6L, 0L, 1104L, 0L, 0L, 0L, 0L, 2UL, 2UL, (ushort)0, (ushort)0, 0u, 9u, 0u);
+            Put(w, 1104, "##CN", 0u, 160L, 8L, 1264L, 0L, 800L, 0L, 0L, 0L, 0L, 0L, (byte)2, (byte)1, (byte)4, (byte)0, 0u, 64u, 0u, 0u, (byte)0, (byte)0, (ushort)0, new byte[48]);
+            Put(w, 1264, "##CN", 0u, 160L, 8L, 0L, 0L, 864L, 0L, 0L, 0L, 0L, 0L, (byte)0, (byte)0, (byte)2, (byte)0, 8u, 8u, 0u, 0u, (byte)0, (byte)0, (ushort)0, new byte[48]);
+            Put(w, 800, "##TX", 0u, 32L, 0L, Text("time", 8));
+            Put(w, 832, "##TX", 0u, 32L, 0L, Text("speed", 8));
+            Put(w, 864, "##TX", 0u, 32L, 0L, Text("temp", 8));
+            Put(w, 1500, "##DZ", 0u, 48L + zipped.Length, 0L, "DT", (byte)0, (byte)0, 0u, records.Length, zipped.Length, zipped.ToArray());
+        }
+        using (MDFReader mdf = MDFReader.open(file, null))
+        {
+            ICNBLOCK temp = mdf.OpenChannels.Find(c => c.Name == "temp");
+            Assert.True(mdf.getRawData(0, 1, temp, out IList<RawDataRecord> raw, out _));
+            Assert.Equal(new[] { 0.05, 0.15 }, new[] { raw[0].Timestamp, raw[1].Timestamp });
+            Assert.Equal(new[] { -5.0, 7.0 }, new[] { MDFReader.getValue(temp, raw[0].Data, ValueObjectFormat.PhyValues), MDFReader.getValue(temp, raw[1].Data, ValueObjectFormat.PhyValues) });
+            Assert.Equal(0.15, mdf.getLength(), 6);
+        }
+    }
+}
