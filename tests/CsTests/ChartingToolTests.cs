@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Data;
 using System.IO;
+using System.Windows.Forms;
 using ElneTix;
 using Xunit;
 
@@ -67,5 +68,33 @@ public class ChartingToolTests
         File.WriteAllBytes(file, new byte[20]);   // cut short inside the identification block
         Assert.False(reader.Read(file));
         Assert.Equal(MDFReader34.MDFReadError.generalReadError, reader.Error);
+    }
+
+    [Fact]
+    public void ChartExportsItsShownChannelsToCsv()
+    {
+        Assert.True(Open(WriteMdfLog(), out var sessions, out _));
+        using (var form = new Form())
+        using (var progress = new ProgressBar())
+        {
+            var chart = new ZentaRio.EFIChart(0, ZentaRio.EFIChart.ChartMode.FILEMODE, form, null, new DorroLio.EvmeLor(), progress);
+            form.Controls.Add(chart);
+            try
+            {
+                Assert.True(chart.LoadPartData(form, sessions[0], 0, sessions[0].parti[0], 0, CommonEnums.SIDE.MAIN, false));
+                // The user shows both channels on the chart (channel manager); the export takes the shown ones.
+                foreach (string guid in chart.SeriesData.GetACopyOfPrivateDictionary().Keys)
+                    chart.SeriesData.SetSeriesVisible(guid, true);
+                string csv = TempFile(".CSV");
+                Assert.True(chart.ExportToCSVFile(false, csv, true));
+                string[] lines = File.ReadAllLines(csv);
+                Assert.Equal("Time;EngineSpeed;CoolantTemperature", lines[0].Trim('\uFEFF', ' '));
+                Assert.Equal(new[] { "0;800;20", "0.1;900;21.5", "0.2;1000;23" }, new[] { lines[1].Trim(), lines[2].Trim(), lines[3].Trim() });
+            }
+            finally
+            {
+                chart.StopWorker2();
+            }
+        }
     }
 }
