@@ -3,11 +3,13 @@ Namespace EctAppLauncher
         ''' <summary>
         ''' Starts a tool and does not wait for it; False when it cannot be started. Under Mono a
         ''' .exe is run by the runtime itself, and the path's "\" separators are turned into the
-        ''' system's (starting a process does not map them). The tool inherits the current folder.
+        ''' system's (starting a process does not map them); a path relative to the current folder, such
+        ''' as the data folder ".", is made full, since a relative name is looked for on the PATH. The tool
+        ''' inherits the current folder.
         ''' </summary>
         Public Function ExecProcessAndLetGo(ByVal fileName As String, ByVal arguments As String) As Boolean
             Try
-                Process.Start(New ProcessStartInfo(fileName.Replace("\"c, IO.Path.DirectorySeparatorChar), arguments) With {.UseShellExecute = False})
+                Process.Start(New ProcessStartInfo(IO.Path.GetFullPath(fileName.Replace("\"c, IO.Path.DirectorySeparatorChar)), arguments) With {.UseShellExecute = False})
                 Return True
             Catch ex As Exception
                 CalneZa.CommonModuleAC.SuperDebugPrint("catch: " & ex.Message)
