@@ -113,5 +113,34 @@ namespace ZentaRio
             ApplyColumnVisibility();
             FitSplitterToGridColumns(ChannelGridAndChartSplitAutoPosition);
         }
+    
+
+        /// <summary>
+        /// The channel panel's Hide all and Show all: every series hidden, or shown with its axis
+        /// (a series shown the first time becomes managed, as when its row is ticked).
+        /// </summary>
+        public void SetAllSeriesVisible(bool visible)
+        {
+            LockSeriesDataGridEvents(true);
+            BeginPrimaryChartUpdate();
+            foreach (string guid in SeriesData.GetACopyOfPrivateDictionary().Keys)
+            {
+                SeriesData.SetSeriesVisible(guid, visible);
+                if (visible)
+                {
+                    SeriesData.SetManaged(guid, true);
+                    SeriesData.SetAxisVisible(guid, true);
+                }
+            }
+            UpdateMaxLabelLengths();
+            RegenChartSeriesAndAxesVisibility_WithChartUpdate();
+            SetSeriesSegment();
+            RaiseSeriesChanged();
+            RefreshCursorValues(-1);
+            EndPrimaryChartUpdate();
+            LockSeriesDataGridEvents(false);
+            UpdateSeriesDataGrid(false);
+            ApplySeriesRowVisibility();
+        }
     }
 }

@@ -186,7 +186,9 @@ public partial class EFIChart
 		detailsToolStrip.GripStyle = ToolStripGripStyle.Hidden;
 		detailsToolStrip.Items.AddRange(new ToolStripItem[] { OpenFileButton, SaveButton, FirstSeparator, ExportButton, PrintButton, compactButton, SecondSeparator, ExpandButton, ThirdSeparator, PlayButton, detailsSeparator });
 		OpenFileButton.Name = "OpenFileButton";
+		OpenFileButton.Click += (s, e) => SetAllSeriesVisible(false);
 		SaveButton.Name = "SaveButton";
+		SaveButton.Click += (s, e) => SetAllSeriesVisible(true);
 		ExportButton.Name = "ExportButton";
 		ExportButton.Click += (s, e) => ManageFileChannels();
 		PrintButton.Name = "PrintButton";
