@@ -1,7 +1,10 @@
 #!/usr/bin/env bash
 # Builds every project of ECT.sln into Bin/ and runs all tests (net48 under Mono, inside Xvfb).
+# The test projects run one after the other: they share the registry, the ECU stand-in and the IPC ports.
 set -euo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
 dotnet build ECT.sln -c Debug -nologo -v q -m
-xvfb-run -a dotnet test ECT.sln --no-build -nologo
+for t in tests/CsTests/CsTests.csproj tests/VbTests/VbTests.vbproj; do
+  xvfb-run -a dotnet test "$t" --no-build -nologo
+done

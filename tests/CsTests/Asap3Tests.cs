@@ -47,7 +47,7 @@ public class Asap3Tests : IDisposable
 
     static byte[] Word(int w) => new[] { (byte)(w >> 8), (byte)w };
     static byte[] Text(string s) => Word(s.Length).Concat(Encoding.UTF8.GetBytes(s.Length % 2 == 1 ? s + " " : s)).ToArray();
-    static byte[] Float(float f) => BitConverter.GetBytes(f).Reverse().ToArray();
+    static byte[] Float(float f) => Enumerable.Reverse(BitConverter.GetBytes(f)).ToArray();
     static int WordAt(byte[] b, int i) => (short)((b[i] << 8) | b[i + 1]);
     static float FloatAt(byte[] b, int i) => BitConverter.ToSingle(b.Skip(i).Take(4).Reverse().ToArray(), 0);
 
