@@ -37,6 +37,9 @@ Public Class MainMenuStart
         LanguageHelper.CommonMenuData = New DataSet
         EvneZa.CaricaFileMenu("ECTMainMenu", LanguageHelper.MainMenuData)
         EvneZa.CaricaFileMenu("MelsaVik", LanguageHelper.CommonMenuData)
+        ' Clients tested before (device panes, tools' starts) leave the device-database client channel registered in this process.
+        Dim client = Runtime.Remoting.Channels.ChannelServices.GetChannel("EFIECTXMLClient")
+        If client IsNot Nothing Then Runtime.Remoting.Channels.ChannelServices.UnregisterChannel(client)
         RemotingHost.RemotingServerModule.StartRemotingServer()
         Call New RemoteDeviceManagementStartStop.RemoteDeviceManagementStartStopClass().InitRemoting(MainMenuStartup.RemoteDeviceManager)
         MainMenuStartup.SharedData = New EvmeLor
