@@ -226,11 +226,6 @@ Partial Module CalibrationHelpers
     End Function
 
 
-    Public Structure DescriptorLine
-        Public Label As String
-        Public Value As Short
-    End Structure
-
     Private Structure ColumnRange
         Public Name As String
         Public StartIndex As Integer
