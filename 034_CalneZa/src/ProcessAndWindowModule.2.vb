@@ -46,11 +46,22 @@ Partial Public Module ProcessAndWindowModule
     ''' <summary>Starts FileName with commandline and returns its process without waiting; Nothing when it can't start.</summary>
     Public Function ExecProcessLetGoAndReturnProcess(ByVal FileName As String, Optional ByVal commandline As String = "") As Process
         Try
-            Return Process.Start(New ProcessStartInfo(FileName, commandline) With {.UseShellExecute = False})
+            Return Process.Start(New ProcessStartInfo(LocalProgramPath(FileName), commandline) With {.UseShellExecute = False})
         Catch ex As Exception
             SuperDebugPrint("catch: " & ex.Message)
             Return Nothing
         End Try
+    End Function
+
+    ''' <summary>
+    ''' A program's path as this system starts it: the "\" of the Windows paths the callers build
+    ''' (e.g. ".\Bin\X.exe" from a relative data folder) turned into this system's separator, made
+    ''' absolute, since Mono's runtime opens neither a "\" path nor starts a relative one. A bare
+    ''' program name stays as it is, for the system to find.
+    ''' </summary>
+    Public Function LocalProgramPath(ByVal FileName As String) As String
+        If Not FileName.Contains("\") AndAlso Not FileName.Contains("/") Then Return FileName
+        Return System.IO.Path.GetFullPath(FileName.Replace("\"c, System.IO.Path.DirectorySeparatorChar))
     End Function
 
 End Module

@@ -256,6 +256,7 @@ Public Module ProcessAndWindowModule
         Dim tt As Int64
         Dim retval As Integer = 1
         ProcessExited = False
+        FileName = LocalProgramPath(FileName)
         directoryname = System.IO.Path.GetDirectoryName(FileName)
         Dim p As System.Diagnostics.Process = New System.Diagnostics.Process()
         p.StartInfo.WorkingDirectory = directoryname
