@@ -1,6 +1,6 @@
-Namespace DeviceEditor
+Namespace fCLw40Oveky4EmgcmsmN
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
-Partial Friend Class DeviceEditorForm
+Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 
     'Richiesto da Progettazione Windows Form

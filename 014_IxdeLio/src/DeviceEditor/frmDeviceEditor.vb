@@ -8,8 +8,8 @@ Imports DevComponents.DotNetBar
 Imports lib_a2lgen_DN.ModuloA2l
 
 
-Namespace DeviceEditor
-Partial Class frmDeviceEditor
+Namespace fCLw40Oveky4EmgcmsmN
+Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 
     Private Sub AddID_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddID.Click

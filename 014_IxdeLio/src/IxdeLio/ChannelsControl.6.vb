@@ -1,4 +1,4 @@
-Imports IxdeLio.DeviceEditor
+Imports fCLw40Oveky4EmgcmsmN.frmDeviceEditor
 Imports DorroLio.TemplateDatabase
 Imports GallaNor.Utilities
 Imports IxdeLio.WaitForms

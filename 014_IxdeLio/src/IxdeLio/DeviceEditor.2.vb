@@ -13,8 +13,8 @@ Imports CalneZa.VersionModule
 
 
 
-Namespace IxdeLio
-Partial Class DeviceEditor
+Namespace fCLw40Oveky4EmgcmsmN
+Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 
     Public CustomTabPage1 As System.Windows.Forms.TabPage

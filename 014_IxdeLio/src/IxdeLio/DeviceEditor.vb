@@ -1,7 +1,7 @@
 Imports CalneZa.MessageModule
 
-Namespace IxdeLio
-Partial Friend Class DeviceEditor
+Namespace fCLw40Oveky4EmgcmsmN
+Partial Friend Class frmDeviceEditor
  Inherits Form
 
 	Private Sub ShowTooltipFormat(ByVal sender As Object, ByVal e As System.EventArgs)

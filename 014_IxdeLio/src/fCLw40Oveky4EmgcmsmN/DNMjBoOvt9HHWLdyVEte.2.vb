@@ -13,29 +13,9 @@ Imports ECTCheckSumProvider
 Imports lib_a2lgen_DN
 
 Namespace fCLw40Oveky4EmgcmsmN
-Partial Class DNMjBoOvt9HHWLdyVEte
+Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 
-	Friend WithEvents TableLayoutPanel15 As System.Windows.Forms.TableLayoutPanel
-	Public WithEvents LabelIndcanbaseLabel_ECU_PC As System.Windows.Forms.Label
-	Public WithEvents CanIDBaseToPC_App As System.Windows.Forms.TextBox
-	Friend WithEvents TableLayout_ID_EFI As System.Windows.Forms.TableLayoutPanel
-	Public WithEvents EFI_id_label As System.Windows.Forms.Label
-	Public WithEvents CanAdrBox As System.Windows.Forms.TextBox
-	Friend WithEvents APP_EFI_ID As System.Windows.Forms.DataGridViewTextBoxColumn
-	Friend WithEvents APP_PC_ECU As System.Windows.Forms.DataGridViewTextBoxColumn
-	Friend WithEvents APP_ECU_PC As System.Windows.Forms.DataGridViewTextBoxColumn
-	Friend WithEvents KER_PC_ECU As System.Windows.Forms.DataGridViewTextBoxColumn
-	Friend WithEvents KER_ECU_PC As System.Windows.Forms.DataGridViewTextBoxColumn
-	Friend WithEvents TranslationPanel As System.Windows.Forms.TableLayoutPanel
-	Friend WithEvents TranslationPicture As System.Windows.Forms.PictureBox
-	Friend WithEvents TranslationDisabled As System.Windows.Forms.RadioButton
-	Friend WithEvents TranslationEnabled As System.Windows.Forms.RadioButton
-	Friend WithEvents TranslationGroup As System.Windows.Forms.GroupBox
-	Friend WithEvents TraslationOptionsLayout As System.Windows.Forms.TableLayoutPanel
-	Friend WithEvents TranslationOptionsPanel As System.Windows.Forms.Panel
-	Friend WithEvents TopProgressBar As System.Windows.Forms.ToolStripProgressBar
-	Friend WithEvents TopMessage As System.Windows.Forms.ToolStripLabel
 
     ''' <summary>
     ''' Records whether the handlers below are attached, so repeated calls of SetCanIdEventHandlers

@@ -21,7 +21,7 @@ Imports GallaNor.LUTModule
 Imports GallaNor.MapModule
 
 Namespace fCLw40Oveky4EmgcmsmN
-Partial Friend Class DNMjBoOvt9HHWLdyVEte
+Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 
 #Region "Funzioni formali relative alla maschera"

@@ -17,7 +17,7 @@ Imports dBvjLF0q4XkIe2doe28D
 
 
 Namespace fCLw40Oveky4EmgcmsmN
-Partial Friend Class DNMjBoOvt9HHWLdyVEte
+Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 
     Public Sub ValorizzaDatiELF()

@@ -7,7 +7,7 @@ Imports WdJodB0oPVxdb6cuq1QA
 Imports SmQ6bD0OcP8bPXSyK44W
 Imports ih5asD0mM7B70KxbL2Fj
 Namespace fCLw40Oveky4EmgcmsmN
-Partial Class DNMjBoOvt9HHWLdyVEte
+Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 
     ''' <summary>

@@ -20,7 +20,7 @@ Imports dBvjLF0q4XkIe2doe28D
 Imports L5jVJBOMJeeYU6glxS1D
 
 Namespace fCLw40Oveky4EmgcmsmN
-Partial Friend Class DNMjBoOvt9HHWLdyVEte
+Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 
     Private Sub SpeTabManToolStripMenuItem_Click(ByVal e As Object, ByVal m As System.EventArgs) Handles SpeTabManToolStripMenuItem.Click

@@ -1,5 +1,5 @@
 Namespace fCLw40Oveky4EmgcmsmN
-Partial Class DNMjBoOvt9HHWLdyVEte
+Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 
     ''' <summary>

@@ -4,7 +4,7 @@ Imports CalneZa.StringModule
 Imports ECTSCLibrary2.Data
 
 Namespace fCLw40Oveky4EmgcmsmN
-    Partial Friend Class DNMjBoOvt9HHWLdyVEte
+    Partial Friend Class frmDeviceEditor
         Inherits System.Windows.Forms.Form
 
         ''' <summary>

@@ -1,5 +1,5 @@
 Namespace fCLw40Oveky4EmgcmsmN
-Partial Class DNMjBoOvt9HHWLdyVEte
+Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 
     'Wird vom Windows Form-Designer benötigt.
@@ -25,6 +25,5 @@ Partial Class DNMjBoOvt9HHWLdyVEte
         MyBase.Dispose(e)
     End Sub
 
-    Public WithEvents ImageList1 As System.Windows.Forms.ImageList
 End Class
 End Namespace

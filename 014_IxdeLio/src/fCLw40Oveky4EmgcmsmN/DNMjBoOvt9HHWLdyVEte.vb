@@ -1,5 +1,5 @@
 Namespace fCLw40Oveky4EmgcmsmN
-Partial Friend Class DNMjBoOvt9HHWLdyVEte
+Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 
     'NOTA: la procedura che segue è richiesta da Progettazione Windows Form
@@ -8,7 +8,7 @@ Partial Friend Class DNMjBoOvt9HHWLdyVEte
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
-        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(DNMjBoOvt9HHWLdyVEte))
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmDeviceEditor))
         Dim DataGridViewCellStyle16 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
         Dim DataGridViewCellStyle17 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
         Dim DataGridViewCellStyle18 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()

@@ -20,7 +20,7 @@ Imports CommentTables
 Imports FSPManagement
 
 Namespace fCLw40Oveky4EmgcmsmN
-Partial Class frmDeviceEditor
+Partial Friend Class frmDeviceEditor
     Inherits Form
 
     ''' <summary>
