@@ -51,6 +51,7 @@ Module EditorStart
                 Return If(isLocked, IxdeLioSharedEnumsModule.IxdeLioExitCode.DeviceNotFound, IxdeLioSharedEnumsModule.IxdeLioExitCode.Ok)
             End If
             extern_shared_IndiceDevice = editIndex
+            ' EDITOR_WINDOW is defined once the window's files are in IxdeLio2.vbproj (see README).
 #If EDITOR_WINDOW Then
             Application.EnableVisualStyles()
             Application.Run(New fCLw40Oveky4EmgcmsmN.frmDeviceEditor())
