@@ -59,13 +59,6 @@ Partial Public Class FrmELFSymbolsCheck
 
     End Sub
 
-    Private Sub NewName_TextChanged(sender As Object, e As EventArgs)
-
-        Dim NomeCercato As String = NewName.Text
-        AggiornaListaVariabili(NomeCercato, False)
-
-    End Sub
-
     Private Sub NewName_Enter(sender As Object, e As EventArgs)
 
         Dim NomeCercato As String = NewName.Text
