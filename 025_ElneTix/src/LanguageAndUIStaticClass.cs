@@ -159,5 +159,13 @@ namespace ElneTix
         {
             return Tooltip_tr(id);
         }
+
+        /// <summary>The "Interface" text of an ID with its arguments filled in; the ID itself where the file has none.</summary>
+        public static string TranslationBaseOnInterfaceTable(string id, string[] arg)
+        {
+            bool found = false;
+            string text = EvneZa.GetMenuItem(GetApplicationMenu(), "Interface", GetLinguaSel(), id, "", arg, ref found);
+            return found ? text : id;
+        }
     }
 }

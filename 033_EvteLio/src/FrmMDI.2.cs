@@ -17,34 +17,34 @@ namespace EvteLio
         {
             SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "BasePeriodMultiplier", new JalroTec
             (
-                sbDQMdGVeoU.Text
+                BasePeriodMultiplier.Text
             )
             );
             SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DataPercentage", new JalroTec
             (
-                dhSQuOtTqge.Text
+                DataPercentage.Text
             )
             );
             SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "DataPercentageAfterTrigger", new JalroTec
             (
-                iRPQursuvt3.Text
+                DataPercentageAfterTrigger.Text
             )
             );
             // The trigger type is stored as the selected index, and LoadConfiguration restores it
             // as an index.
             SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerType", new JalroTec
             (
-                AnuQu4wU8jg.SelectedIndex
+                TriggerType.SelectedIndex
             )
             );
             SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerChannelName", new JalroTec
             (
-                mmnQu8vr3wl.Text
+                TriggerChannelNameList.Text
             )
             );
             SettingsStaticClass.ApplicationLevelSettingsObj.SetSetting("OscilloscopeConfiguration", "TriggerChannelValue", new JalroTec
             (
-                C6qQuUlhuGh.Text
+                TriggerChannelValue.Text
             )
             );
             string text = "";
@@ -56,11 +56,11 @@ namespace EvteLio
                 text += "<channellist>";
                 foreach (DataRow dataRow in ProjectLibrary.ActiveConfigurationChannelTable.Rows)
                 {
-                    // TryGetValue leaves flag false for a channel missing from xdkQMlYFS1k, so
+                    // TryGetValue leaves flag false for a channel missing from autoMinMaxByChannel, so
                     // that channel is saved with autoscale False.
                     string text2 = (string)dataRow["Name"];
                     bool flag;
-                    xdkQMlYFS1k.TryGetValue(text2, out flag);
+                    autoMinMaxByChannel.TryGetValue(text2, out flag);
                     text += "<channel>";
                     text += "<name>";
                     text += text2;
@@ -80,14 +80,14 @@ namespace EvteLio
         }
         private void LoadConfiguration()
         {
-            // Settings are restored only when the stored DeviceBaseName matches QdnQMuguEkc.Text,
+            // Settings are restored only when the stored DeviceBaseName matches DeviceList.Text,
             // ignoring case. Otherwise every control keeps its current value.
-            if (SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DeviceBaseName", "").settingValue.ToUpper() == QdnQMuguEkc.Text.ToUpper())
+            if (SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DeviceBaseName", "").settingValue.ToUpper() == DeviceList.Text.ToUpper())
             {
                 string text = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DataPercentage", "").settingValue;
-                dhSQuOtTqge.Text = ( string.IsNullOrEmpty(text) ? dhSQuOtTqge.Text : text );
+                DataPercentage.Text = ( string.IsNullOrEmpty(text) ? DataPercentage.Text : text );
                 text = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DataPercentageAfterTrigger", "").settingValue;
-                iRPQursuvt3.Text = ( string.IsNullOrEmpty(text) ? iRPQursuvt3.Text : text );
+                DataPercentageAfterTrigger.Text = ( string.IsNullOrEmpty(text) ? DataPercentageAfterTrigger.Text : text );
                 text = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "TriggerType", "").settingValue;
                 if (!string.IsNullOrEmpty(text))
                 {
@@ -98,25 +98,25 @@ namespace EvteLio
                     {
                         num = 0;
                     }
-                    AnuQu4wU8jg.SelectedIndex = num;
+                    TriggerType.SelectedIndex = num;
                 }
                 else
                 {
-                    AnuQu4wU8jg.SelectedIndex = 0;
+                    TriggerType.SelectedIndex = 0;
                 }
                 text = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "TriggerChannelName", "").settingValue;
                 // If the saved channel is not in the list, the first item is used. An empty list
                 // leaves the text as it is.
-                if (mmnQu8vr3wl.Items.Contains(text))
+                if (TriggerChannelNameList.Items.Contains(text))
                 {
-                    mmnQu8vr3wl.Text = text;
+                    TriggerChannelNameList.Text = text;
                 }
-                else if (mmnQu8vr3wl.Items.Count > 0)
+                else if (TriggerChannelNameList.Items.Count > 0)
                 {
-                    mmnQu8vr3wl.Text=mmnQu8vr3wl.Items[0].ToString();
+                    TriggerChannelNameList.Text=TriggerChannelNameList.Items[0].ToString();
                 }
                 text = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "TriggerChannelValue", "").settingValue;
-                C6qQuUlhuGh.Text = ( string.IsNullOrEmpty(text) ? C6qQuUlhuGh.Text : text );
+                TriggerChannelValue.Text = ( string.IsNullOrEmpty(text) ? TriggerChannelValue.Text : text );
                 text = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "EnabledChannels", "").settingValue;
                 // This guard accepts only the shape SaveConfiguration writes. Text that does not
                 // start with "<channellist>", or has no channel entries, leaves the grid
@@ -136,7 +136,7 @@ namespace EvteLio
                             // Listed channels are switched on with their saved autoscale. Rows not
                             // in the list are not cleared here, and a name that matches no row is
                             // ignored.
-                            foreach (GridRow gridRow in ((GridContainer)r7BQuQ0xcus.PrimaryGrid).Rows)
+                            foreach (GridRow gridRow in ((GridContainer)channelEnablingGrid.PrimaryGrid).Rows)
                             {
                                 if (Convert.ToString(gridRow.Cells["ChannelName"].Value) == text2)
                                 {
@@ -158,22 +158,22 @@ namespace EvteLio
         private void StepProcessingProgress()
         {
             // The value counts up by one and wraps from 100 to 0, for example 99, 100, 0, 1.
-            if (n63QKry56Qo.Value == 100)
+            if (showingProgressCircle.Value == 100)
             {
-                n63QKry56Qo.Value = 0;
+                showingProgressCircle.Value = 0;
             }
             else
             {
-                n63QKry56Qo.Value += 1;
+                showingProgressCircle.Value += 1;
             }
-            n63QKry56Qo.Refresh();
+            showingProgressCircle.Refresh();
         }
         private bool CheckOscillogramAvailable()
         {
             // All three comparisons must pass before the recording status is read. The &&
             // operators short-circuit, so the status channel is never read while the on-screen
             // trigger, period, buffer or channel settings differ from the ECU's.
-            if (ProjectLibrary.MyOscilloscope.UITriggerDataMatchECUTriggerData(mmnQu8vr3wl.Text, (byte)AnuQu4wU8jg.SelectedIndex, C6qQuUlhuGh.Text) && ProjectLibrary.MyOscilloscope.UIPeriodAndDataBufferUsageDataMatchECUPeriodAndDataBufferUsageData(Convert.ToInt32(sbDQMdGVeoU.Text), Convert.ToInt32(dhSQuOtTqge.Text), Convert.ToInt32(iRPQursuvt3.Text)) && ProjectLibrary.MyOscilloscope.UIAcquiredChannelsListMatchesECUAcquiredChannelsList())
+            if (ProjectLibrary.MyOscilloscope.UITriggerDataMatchECUTriggerData(TriggerChannelNameList.Text, (byte)TriggerType.SelectedIndex, TriggerChannelValue.Text) && ProjectLibrary.MyOscilloscope.UIPeriodAndDataBufferUsageDataMatchECUPeriodAndDataBufferUsageData(Convert.ToInt32(BasePeriodMultiplier.Text), Convert.ToInt32(DataPercentage.Text), Convert.ToInt32(DataPercentageAfterTrigger.Text)) && ProjectLibrary.MyOscilloscope.UIAcquiredChannelsListMatchesECUAcquiredChannelsList())
             {
                 string s = "";
                 ProjectLibrary.ectserver.ReadChannelValue(ProjectLibrary.MyOscilloscope.DeviceFullName, ProjectLibrary.MyOscilloscope.XA_RecordingStatusAddress.name, ref s);
@@ -190,20 +190,20 @@ namespace EvteLio
                 // Only a status value above 3 counts as a finished recording that can be shown.
                 if (num > 3)
                 {
-                    TgdQK6U2wFI.Enabled = true;
+                    ReloadDataButton.Enabled = true;
                     return true;
                 }
             }
-            // Every failing path ends here, so TgdQK6U2wFI is enabled only while the last check
+            // Every failing path ends here, so ReloadDataButton is enabled only while the last check
             // passed.
-            TgdQK6U2wFI.Enabled = false;
+            ReloadDataButton.Enabled = false;
             return false;
         }
         private void StartRedraw()
         {
-            VwBQMsVTN01 = new Stopwatch();
-            VwBQMsVTN01.Start();
-            RedrawRequest();
+            elapsedTimer = new Stopwatch();
+            elapsedTimer.Start();
+            ReadAcquiredRecord();
         }
         private void ShowOscillogram_Click(object m, EventArgs o)
         {
@@ -274,8 +274,8 @@ namespace EvteLio
         private void SaveDataToFile(string type,string directory)
         {
 
-            // Export runs only while PkpQuX0Ny6b is disabled. Otherwise the call does nothing.
-            if (!PkpQuX0Ny6b.Enabled)
+            // Export runs only while reloadOperationTimer is disabled. Otherwise the call does nothing.
+            if (!reloadOperationTimer.Enabled)
             {
 
                 // Disabling the form blocks user input while rows are switched and exported. The
@@ -283,19 +283,19 @@ namespace EvteLio
                 // reach it.
                 this.Enabled = false;
 
-                // Remembers the active row so that its SizeContainer can be reapplied after the
+                // Remembers the active row so that its AcquisitionRecord can be reapplied after the
                 // loop. The loop applies every row's container in turn.
                 int gridIndex = -1;
-                if (iqNQhHdwuUl.PrimaryGrid.ActiveRow != null)
+                if (history.PrimaryGrid.ActiveRow != null)
                 {
-                    gridIndex = iqNQhHdwuUl.PrimaryGrid.ActiveRow.Index;
+                    gridIndex = history.PrimaryGrid.ActiveRow.Index;
                 }
-                else if (iqNQhHdwuUl.PrimaryGrid.ActiveCell != null)
+                else if (history.PrimaryGrid.ActiveCell != null)
                 {
-                    gridIndex = iqNQhHdwuUl.PrimaryGrid.ActiveCell.RowIndex;
+                    gridIndex = history.PrimaryGrid.ActiveCell.RowIndex;
                 }
 
-                for (int i = 0; i < iqNQhHdwuUl.PrimaryGrid.Rows.Count; i++)
+                for (int i = 0; i < history.PrimaryGrid.Rows.Count; i++)
                 {
 
                     // A failure on one row is logged and the loop moves on, so one bad export
@@ -303,12 +303,12 @@ namespace EvteLio
                     try
                     {
 
-                        // dyhQMidfV2e is indexed by grid row, so it must hold at least one entry
+                        // records is indexed by grid row, so it must hold at least one entry
                         // per row. A missing entry throws and is logged by the catch below.
-                        SizeContainer sizeContainer = dyhQMidfV2e[i];
-                        ApplySizeContainer(sizeContainer);
+                        AcquisitionRecord sizeContainer = records[i];
+                        ShowRecord(sizeContainer);
 
-                        string fileName = Settings.Default.filePrefix + (string)((GridRow)iqNQhHdwuUl.PrimaryGrid.Rows[i]).Cells[qnkQhesIUXg].Value;
+                        string fileName = Settings.Default.filePrefix + (string)((GridRow)history.PrimaryGrid.Rows[i]).Cells[DateAndTime].Value;
 
 
                         switch (type)
@@ -322,7 +322,7 @@ namespace EvteLio
                                     fileName = fileName.Replace("/", "_").Replace(".", "_").Replace(":", "_");
                                     fileName = fileName + ".MDF";
                                     string pathTosave = Path.Combine(directory, fileName);
-                                    GLMQMJApJ4d.ExportToMDFFile(pathTosave, true);
+                                    chart.ExportToMDFFile(pathTosave, true);
                                     break;
                                 }
                             case "CSV":
@@ -330,7 +330,7 @@ namespace EvteLio
                                     fileName = fileName.Replace("/", "_").Replace(".", "_").Replace(":", "_");
                                     fileName = fileName + ".CSV";
                                     string pathTosave = Path.Combine(directory, fileName);
-                                    GLMQMJApJ4d.ExportToCSVFile(V2JQhWogn2M.Checked, pathTosave, true);
+                                    chart.ExportToCSVFile(ExportToCsvFileToolStripMenuItem.Checked, pathTosave, true);
                                     break;
                                 }
                         }
@@ -343,9 +343,9 @@ namespace EvteLio
                 }
                 if (gridIndex > -1)
                 {
-                    SizeContainer sizeContainer = dyhQMidfV2e[gridIndex];
+                    AcquisitionRecord sizeContainer = records[gridIndex];
 
-                    ApplySizeContainer(sizeContainer);
+                    ShowRecord(sizeContainer);
                 }
                 this.Enabled = true;
             }
@@ -357,10 +357,10 @@ namespace EvteLio
         {
             // Assigning Text moves the caret, so the caret position is saved and restored. Setting
             // Text raises this handler again, but that second pass finds nothing left to strip.
-            int selectionStart = KWDQK2tArkp.SelectionStart;
-            KWDQK2tArkp.Text = RemoveInvalidChars(KWDQK2tArkp.Text);
-            KWDQK2tArkp.SelectionStart = selectionStart;
-            Settings.Default.filePrefix = KWDQK2tArkp.Text;
+            int selectionStart = PrefixBox.SelectionStart;
+            PrefixBox.Text = RemoveInvalidChars(PrefixBox.Text);
+            PrefixBox.SelectionStart = selectionStart;
+            Settings.Default.filePrefix = PrefixBox.Text;
             Settings.Default.Save();
         }
         /// <summary>
@@ -387,7 +387,7 @@ namespace EvteLio
             // only if Close throws, so the close is retried.
             if ((ProjectLibrary.extern_pending_quit) && (Application.OpenForms.Count == 1))
             {
-                XwFQKlWtwan.Enabled = false;
+                startupTimer.Enabled = false;
                 try
                 {
                     Close();
@@ -395,16 +395,16 @@ namespace EvteLio
                 catch
                 {
 
-                    XwFQKlWtwan.Enabled = true;
+                    startupTimer.Enabled = true;
                 }
                 return;
             }
 
 
-            // kqLQM6JSmAd is set by the first Paint, so window commands wait until the form has
+            // isPainted is set by the first Paint, so window commands wait until the form has
             // been drawn. The received flag is cleared even when other forms are open, so such a
             // command is dropped.
-            if (ProjectLibrary.extern_pending_windowstate_received && kqLQM6JSmAd)
+            if (ProjectLibrary.extern_pending_windowstate_received && isPainted)
             {
                 ProjectLibrary.extern_pending_windowstate_received = false;
                 if (Application.OpenForms.Count == 1)
@@ -433,9 +433,9 @@ namespace EvteLio
             }
 
 
-            if (tVAQMnsaPDA && kqLQM6JSmAd)
+            if (isFitToScreenPending && isPainted)
             {
-                tVAQMnsaPDA = false;
+                isFitToScreenPending = false;
                 /*------------------------------*/
                 // Fit the form inside its screen
                 /*------------------------------*/
@@ -444,17 +444,17 @@ namespace EvteLio
             }
 
 
-            // A reload waits while PkpQuX0Ny6b is enabled. The flag stays set until then, so the
+            // A reload waits while reloadOperationTimer is enabled. The flag stays set until then, so the
             // reload runs on the first tick after it is disabled.
-            if (ProjectLibrary.extern_Pending_reload_DEVICE && !this.PkpQuX0Ny6b.Enabled)
+            if (ProjectLibrary.extern_Pending_reload_DEVICE && !this.reloadOperationTimer.Enabled)
             {
                 ProjectLibrary.extern_Pending_reload_DEVICE = false;
                 // The device is chosen first so that the combo box, channel grid and configuration
                 // are rebuilt from the new device.
-                InitializeDeviceSelection();
-                ReGenerateButtonStateModeComboB();
-                ReGenerateChannelSelectionSGridCtrl();
-                ReGenerateConfiguration();
+                LoadDeviceList();
+                ReadDeviceSettings();
+                PopulateChannelGrid();
+                LoadConfiguration();
             }
 
         }
@@ -626,7 +626,7 @@ namespace EvteLio
         }
         private void FrmMDI_Paint(object m, PaintEventArgs o)
         {
-            kqLQM6JSmAd = true;
+            isPainted = true;
         }
         private void FrmMDI_Closed(object m, EventArgs o)
         {
@@ -638,11 +638,11 @@ namespace EvteLio
         /// <param name="disposing"><b>true</b> to release both managed and unmanaged resources; <b>false</b> to release only unmanaged resources.</param>
         protected override void Dispose(bool disposing)
         {
-            // GMEQMYKFR6L is released only on an explicit Dispose, not when called from a
+            // components is released only on an explicit Dispose, not when called from a
             // finalizer.
-            if (disposing && this.GMEQMYKFR6L != null)
+            if (disposing && this.components != null)
             {
-                this.GMEQMYKFR6L.Dispose();
+                this.components.Dispose();
             }
             base.Dispose(disposing);
         }

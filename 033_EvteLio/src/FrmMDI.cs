@@ -22,27 +22,36 @@ namespace EvteLio
 		private bool isAcquiring;
 		private bool isReady;
 		private float screenMultiplier;
-		private MainForm.UpdateUiDelegate updateCallback;
-		private ulong sampleCounter;
-		private bool isReading;
-		private System.Diagnostics.Stopwatch stopwatch;
-		private ulong lastSampleCounter;
+		private MainForm.UpdateCallback updateCallback;
+		private ulong runCount;
+		private bool isReadingData;
+		private System.Diagnostics.Stopwatch elapsedTimer;
+		private ulong recordCount;
 		private bool stopRequested;
-		private List<MainForm.ChannelEntry> channelEntries;
-		private Dictionary<string, bool> channelVisibility;
+		private Dictionary<string, bool> autoMinMaxByChannel;
 		private bool isPaused;
 		private bool isLoading;
 		private bool isSaving;
-		private bool showGrid;
+		private bool mShowXAxisGridLines;
 		private bool showLegend;
-		private int lineWidth;
-		private int zoomFactor;
-		private System.Drawing.Color gridColor;
+		private int mLineThickness;
+		private int mCursorCount;
+		private System.Drawing.Color mAxisGridLineColor;
 		private bool autoScaleX;
 		private bool autoScaleY;
-		private MainForm.ChartSettings chartSettings;
 		private bool isRecording;
-		private System.Windows.Forms.ProgressBar progressBar;
+		private List<AcquisitionRecord> records = new List<AcquisitionRecord>();
+		private WorkerState workerState;
+		private bool isRepeatMode;
+		private bool isPainted;
+		private bool isFitToScreenPending;
+		private bool mShowYAxesGridLines;
+		private bool mEnableTooltips;
+		private bool mEnableCurrentValuesOnChartBackground;
+		private bool mEnableCurrentValuesOnBalloon;
+		private bool mEnableAutoSplitPosition;
+		private bool mEnableSavedChannelProperties;
+		private System.Windows.Forms.ProgressBar chartProgressBar;
 		private ZentaRio.EFIChart chart;
 		private System.ComponentModel.IContainer components;
 		private DevComponents.Editors.ComboItem comboItem1;
@@ -57,15 +66,15 @@ namespace EvteLio
 		private DevComponents.Editors.ComboItem comboItem10;
 		private DevComponents.Editors.ComboItem comboItem11;
 		private DevComponents.Editors.ComboItem comboItem12;
-		private DevComponents.DotNetBar.Bar deviceBar;
-		private DevComponents.DotNetBar.LabelItem deviceLabel;
-		private DevComponents.DotNetBar.ComboBoxItem deviceComboBox;
+		private DevComponents.DotNetBar.Bar mainSettingsBar;
+		private DevComponents.DotNetBar.LabelItem DeviceLabel;
+		private DevComponents.DotNetBar.ComboBoxItem DeviceList;
 		private DevComponents.Editors.ComboItem comboItem13;
 		private DevComponents.Editors.ComboItem comboItem14;
-		private DevComponents.DotNetBar.LabelItem labelItem1;
-		private DevComponents.DotNetBar.TextBoxItem textBoxItem1;
-		private DevComponents.DotNetBar.LabelItem labelItem2;
-		private DevComponents.DotNetBar.ComboBoxItem comboBoxItem1;
+		private DevComponents.DotNetBar.LabelItem BasePeriodLabel;
+		private DevComponents.DotNetBar.TextBoxItem BasePeriod;
+		private DevComponents.DotNetBar.LabelItem MultiplierLabel;
+		private DevComponents.DotNetBar.ComboBoxItem BasePeriodMultiplier;
 		private DevComponents.Editors.ComboItem comboItem15;
 		private DevComponents.Editors.ComboItem comboItem16;
 		private DevComponents.Editors.ComboItem comboItem17;
@@ -76,143 +85,143 @@ namespace EvteLio
 		private DevComponents.Editors.ComboItem comboItem22;
 		private DevComponents.Editors.ComboItem comboItem23;
 		private DevComponents.Editors.ComboItem comboItem24;
-		private DevComponents.DotNetBar.LabelItem labelItem3;
-		private DevComponents.DotNetBar.ComboBoxItem stepComboBox;
-		private DevComponents.DotNetBar.LabelItem labelItem4;
-		private DevComponents.DotNetBar.ComboBoxItem percentComboBox;
-		private DevComponents.DotNetBar.SuperGrid.SuperGridControl channelsGrid;
-		private DevComponents.DotNetBar.SuperGrid.GridColumn gridColumn1;
-		private DevComponents.DotNetBar.SuperGrid.GridColumn gridColumn2;
-		private DevComponents.DotNetBar.Bar chartBar;
-		private DevComponents.DotNetBar.LabelItem labelItem5;
-		private DevComponents.DotNetBar.ComboBoxItem comboBoxItem2;
+		private DevComponents.DotNetBar.LabelItem DataPercLabel;
+		private DevComponents.DotNetBar.ComboBoxItem DataPercentage;
+		private DevComponents.DotNetBar.LabelItem DataPercentageAfterTriggerLabel;
+		private DevComponents.DotNetBar.ComboBoxItem DataPercentageAfterTrigger;
+		private DevComponents.DotNetBar.SuperGrid.SuperGridControl channelEnablingGrid;
+		private DevComponents.DotNetBar.SuperGrid.GridColumn EnabledChannel;
+		private DevComponents.DotNetBar.SuperGrid.GridColumn ChannelName;
+		private DevComponents.DotNetBar.Bar activationBar;
+		private DevComponents.DotNetBar.LabelItem TriggerTypeLabel;
+		private DevComponents.DotNetBar.ComboBoxItem TriggerType;
 		private DevComponents.Editors.ComboItem comboItem25;
 		private DevComponents.Editors.ComboItem comboItem26;
 		private DevComponents.Editors.ComboItem comboItem27;
-		private DevComponents.DotNetBar.LabelItem labelItem6;
-		private DevComponents.DotNetBar.LabelItem labelItem7;
-		private DevComponents.DotNetBar.ButtonItem buttonItem1;
-		private DevComponents.DotNetBar.ComboBoxItem comboBoxItem3;
-		private DevComponents.DotNetBar.TextBoxItem textBoxItem2;
+		private DevComponents.DotNetBar.LabelItem TriggerChannelNameLabel;
+		private DevComponents.DotNetBar.LabelItem TriggerVariableValueLabel;
+		private DevComponents.DotNetBar.ButtonItem ReloadDataButton;
+		private DevComponents.DotNetBar.ComboBoxItem TriggerChannelNameList;
+		private DevComponents.DotNetBar.TextBoxItem TriggerChannelValue;
 		private System.Windows.Forms.Panel gridPanel;
-		private DevComponents.DotNetBar.ExpandableSplitter gridSplitter;
+		private DevComponents.DotNetBar.ExpandableSplitter gridAndChartExpandableSplitter;
 		private System.Windows.Forms.Panel chartPanel;
-		private System.ComponentModel.BackgroundWorker backgroundWorker1;
-		private System.Windows.Forms.Timer acquisitionTimer;
-		private System.Windows.Forms.TableLayoutPanel chartsLayoutPanel;
+		private System.ComponentModel.BackgroundWorker updatingChartBackgroundWorker;
+		private System.Windows.Forms.Timer reloadOperationTimer;
+		private System.Windows.Forms.TableLayoutPanel chartTableLayout;
 		private DevComponents.Editors.ComboItem comboItem28;
 		private DevComponents.Editors.ComboItem comboItem29;
 		private DevComponents.Editors.ComboItem comboItem30;
 		private DevComponents.Editors.ComboItem comboItem31;
 		private DevComponents.Editors.ComboItem comboItem32;
 		private System.Windows.Forms.ToolStrip mainToolStrip;
-		private System.Windows.Forms.ToolStripDropDownButton toolStripDropDownButton1;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem1;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem2;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem3;
-		private System.Windows.Forms.ToolStripSeparator toolStripSeparator1;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem4;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem5;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem6;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem7;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem8;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem9;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem10;
+		private System.Windows.Forms.ToolStripDropDownButton FileToolStripMenuItem;
+		private System.Windows.Forms.ToolStripMenuItem OpenMenu_Quick;
+		private System.Windows.Forms.ToolStripMenuItem OpenMenu_Quick_Select_Channels;
+		private System.Windows.Forms.ToolStripMenuItem OpenMenu;
 		private System.Windows.Forms.ToolStripSeparator toolStripSeparator2;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem11;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem12;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem13;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem14;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem15;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem16;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem17;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem18;
+		private System.Windows.Forms.ToolStripMenuItem OpenFileForComparisonMenu_Quick;
+		private System.Windows.Forms.ToolStripMenuItem OpenFileForComparisonMenu_Quick_Select_Channels;
+		private System.Windows.Forms.ToolStripMenuItem OpenFileForComparisonMenu;
+		private System.Windows.Forms.ToolStripMenuItem OffsetMenuGroup;
+		private System.Windows.Forms.ToolStripMenuItem offsetValueToolStripMenuItem;
+		private System.Windows.Forms.ToolStripMenuItem offsetBetween2XValuesToolStripMenuItem;
+		private System.Windows.Forms.ToolStripMenuItem CloseComparisonFileMenu;
+		private System.Windows.Forms.ToolStripSeparator toolStripSeparator1;
+		private System.Windows.Forms.ToolStripMenuItem PrintToolStripMenuItem;
+		private System.Windows.Forms.ToolStripMenuItem ExportToolStripMenuItem;
+		private System.Windows.Forms.ToolStripMenuItem ExportOptionsIncludedInTheChartingLibraryToolStripMenuItem;
+		private System.Windows.Forms.ToolStripMenuItem ExportImage;
+		private System.Windows.Forms.ToolStripMenuItem ExportToCsvFileToolStripMenuItem;
+		private System.Windows.Forms.ToolStripMenuItem ExportToEBLfileToolStripMenuItem;
+		private System.Windows.Forms.ToolStripMenuItem ExportToMDFFileToolStripMenuItem;
+		private System.Windows.Forms.ToolStripMenuItem ExportTo2DFormatToolStripMenuItem;
 		private System.Windows.Forms.ToolStripSeparator toolStripSeparator3;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem19;
-		private System.Windows.Forms.ToolStripDropDownButton toolStripDropDownButton2;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem20;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem21;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem22;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem23;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem24;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem25;
-		private System.Windows.Forms.ToolStripSeparator toolStripSeparator4;
-		private System.Windows.Forms.ToolStripDropDownButton toolStripDropDownButton3;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem26;
-		private System.Windows.Forms.ToolStripSeparator toolStripSeparator5;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem27;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem28;
+		private System.Windows.Forms.ToolStripMenuItem ExitToolStripMenuItem;
+		private System.Windows.Forms.ToolStripDropDownButton CursorsMenuItem;
+		private System.Windows.Forms.ToolStripMenuItem cursor1ToolStripMenuItem;
+		private System.Windows.Forms.ToolStripMenuItem cursor2ToolStripMenuItem;
+		private System.Windows.Forms.ToolStripMenuItem CursorWidthMenu;
+		private System.Windows.Forms.ToolStripMenuItem CursorWidth1;
+		private System.Windows.Forms.ToolStripMenuItem CursorWidth3;
+		private System.Windows.Forms.ToolStripMenuItem CursorWidth5;
+		private System.Windows.Forms.ToolStripSeparator toolStripSeparator18;
+		private System.Windows.Forms.ToolStripDropDownButton OptionsMenu;
+		private System.Windows.Forms.ToolStripMenuItem TTHelpMenu;
 		private System.Windows.Forms.ToolStripSeparator toolStripSeparator6;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem29;
-		private System.Windows.Forms.ToolStripSeparator toolStripSeparator7;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem30;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem31;
+		private System.Windows.Forms.ToolStripMenuItem ValuesOnChartBackgroundMenu;
+		private System.Windows.Forms.ToolStripMenuItem ValuesOnBalloonMenu;
 		private System.Windows.Forms.ToolStripSeparator toolStripSeparator8;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem32;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem33;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem34;
+		private System.Windows.Forms.ToolStripMenuItem AutoSplitPositionMenu;
 		private System.Windows.Forms.ToolStripSeparator toolStripSeparator9;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem35;
-		private System.Windows.Forms.ToolStripComboBox toolStripComboBox1;
+		private System.Windows.Forms.ToolStripMenuItem ApplySavedChannelPropertiesMenu;
+		private System.Windows.Forms.ToolStripMenuItem ClearHistoryMenu;
 		private System.Windows.Forms.ToolStripSeparator toolStripSeparator10;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem36;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem37;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem38;
-		private System.Windows.Forms.ToolStripSeparator toolStripSeparator11;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem39;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem40;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem41;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem42;
-		private System.Windows.Forms.ToolStripSeparator toolStripSeparator12;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem43;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem44;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem45;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem46;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem47;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem48;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem49;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem50;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem51;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem52;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem53;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem54;
-		private System.Windows.Forms.ToolStripSeparator toolStripSeparator13;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem55;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem56;
+		private System.Windows.Forms.ToolStripMenuItem LayoutListManagementMenu;
+		private System.Windows.Forms.ToolStripMenuItem FileBasedLayoutListMenu;
+		private System.Windows.Forms.ToolStripMenuItem CommonLayoutListMenu;
 		private System.Windows.Forms.ToolStripSeparator toolStripSeparator14;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem57;
-		private System.Windows.Forms.ToolStripSeparator toolStripSeparator15;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem58;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem59;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem60;
+		private System.Windows.Forms.ToolStripMenuItem SegmentCountToolStripMenuItem;
+		private System.Windows.Forms.ToolStripComboBox SegmentCountCombo;
+		private System.Windows.Forms.ToolStripSeparator toolStripSeparator11;
+		private System.Windows.Forms.ToolStripMenuItem BackgroundColorMenu;
+		private System.Windows.Forms.ToolStripMenuItem BlackBackgroundMenu;
+		private System.Windows.Forms.ToolStripMenuItem WhiteBackgroundMenu;
 		private System.Windows.Forms.ToolStripSeparator toolStripSeparator16;
-		private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem61;
-		private System.Windows.Forms.ToolStripButton toolStripButton1;
-		private System.Windows.Forms.ToolStripButton toolStripButton2;
-		private DevComponents.DotNetBar.LabelItem labelItem8;
-		private DevComponents.DotNetBar.LabelItem labelItem9;
-		private DevComponents.DotNetBar.SuperGrid.GridColumn gridColumn3;
-		private DevComponents.DotNetBar.ButtonItem buttonItem2;
-		private DevComponents.DotNetBar.LabelItem labelItem10;
-		private DevComponents.DotNetBar.ButtonItem buttonItem3;
-		private System.Windows.Forms.SplitContainer splitContainer1;
-		private DevComponents.DotNetBar.SuperGrid.SuperGridControl recordsGrid;
-		private DevComponents.DotNetBar.SuperGrid.GridColumn gridColumn4;
-		private DevComponents.DotNetBar.SuperGrid.GridColumn gridColumn5;
-		private DevComponents.DotNetBar.SuperGrid.GridColumn gridColumn6;
-		private DevComponents.DotNetBar.LabelItem labelItem11;
-		private System.ComponentModel.BackgroundWorker backgroundWorker2;
-		private DevComponents.DotNetBar.ButtonItem buttonItem4;
-		private DevComponents.DotNetBar.CircularProgressItem circularProgressItem1;
-		private DevComponents.DotNetBar.CircularProgressItem circularProgressItem2;
-		private DevComponents.DotNetBar.ButtonItem buttonItem5;
-		private DevComponents.DotNetBar.Bar recordBar;
-		private DevComponents.DotNetBar.ButtonItem buttonItem6;
-		private DevComponents.DotNetBar.ButtonItem buttonItem7;
-		private DevComponents.DotNetBar.ButtonItem buttonItem8;
-		private DevComponents.DotNetBar.LabelItem labelItem12;
-		private DevComponents.DotNetBar.LabelItem labelItem13;
-		private DevComponents.DotNetBar.TextBoxItem filePrefixTextBox;
+		private System.Windows.Forms.ToolStripMenuItem AxesGridManagementMenu;
+		private System.Windows.Forms.ToolStripMenuItem showXAxisGridLinesMenu;
+		private System.Windows.Forms.ToolStripMenuItem showYAxesGridLinesMenu;
+		private System.Windows.Forms.ToolStripMenuItem axesGridLinesColorMenu;
+		private System.Windows.Forms.ToolStripSeparator toolStripSeparator12;
+		private System.Windows.Forms.ToolStripMenuItem eventToolStripMenuItem;
+		private System.Windows.Forms.ToolStripMenuItem eventLineWidth;
+		private System.Windows.Forms.ToolStripMenuItem EventWidth1;
+		private System.Windows.Forms.ToolStripMenuItem EventWidth3;
+		private System.Windows.Forms.ToolStripMenuItem EventWidth5;
+		private System.Windows.Forms.ToolStripMenuItem eventLinePattern;
+		private System.Windows.Forms.ToolStripMenuItem eventSolidLine;
+		private System.Windows.Forms.ToolStripMenuItem eventDashLine;
+		private System.Windows.Forms.ToolStripMenuItem eventDashDotLine;
+		private System.Windows.Forms.ToolStripMenuItem eventDotLine;
+		private System.Windows.Forms.ToolStripMenuItem eventSmallDotLine;
+		private System.Windows.Forms.ToolStripMenuItem eventLineColor;
+		private System.Windows.Forms.ToolStripSeparator toolStripSeparator7;
+		private System.Windows.Forms.ToolStripMenuItem showEventOffset;
+		private System.Windows.Forms.ToolStripMenuItem showEventIndex;
+		private System.Windows.Forms.ToolStripSeparator toolStripSeparator15;
+		private System.Windows.Forms.ToolStripMenuItem BandsVisibility;
+		private System.Windows.Forms.ToolStripSeparator toolStripSeparator13;
+		private System.Windows.Forms.ToolStripMenuItem UserInteractionWhileOpeningFilesMenuItem;
+		private System.Windows.Forms.ToolStripMenuItem AutomaticallyDeleteDuplicateChannelsMenuItem;
+		private System.Windows.Forms.ToolStripMenuItem AskTheUserWhetherToShowDuplicateChannelsMenuItem;
+		private System.Windows.Forms.ToolStripSeparator toolStripSeparator17;
+		private System.Windows.Forms.ToolStripMenuItem dateAxisToolStripMenuItem;
+		private System.Windows.Forms.ToolStripButton ZoomOutToolStripMenuItem;
+		private System.Windows.Forms.ToolStripButton pz;
+		private DevComponents.DotNetBar.LabelItem labelCounter;
+		private DevComponents.DotNetBar.LabelItem labelPeriod;
+		private DevComponents.DotNetBar.SuperGrid.GridColumn AutoScale;
+		private DevComponents.DotNetBar.ButtonItem SingleRunButton;
+		private DevComponents.DotNetBar.LabelItem InfoMessage;
+		private DevComponents.DotNetBar.ButtonItem StartStopButton;
+		private System.Windows.Forms.SplitContainer ChannelList_History_Splitter;
+		private DevComponents.DotNetBar.SuperGrid.SuperGridControl history;
+		private DevComponents.DotNetBar.SuperGrid.GridColumn Index;
+		private DevComponents.DotNetBar.SuperGrid.GridColumn DateAndTime;
+		private DevComponents.DotNetBar.SuperGrid.GridColumn ChartColumn;
+		private DevComponents.DotNetBar.LabelItem separator1;
+		private System.ComponentModel.BackgroundWorker downloadingBackgroundWorker;
+		private DevComponents.DotNetBar.ButtonItem RefreshButton;
+		private DevComponents.DotNetBar.CircularProgressItem downloadingProgressCircle;
+		private DevComponents.DotNetBar.CircularProgressItem showingProgressCircle;
+		private DevComponents.DotNetBar.ButtonItem AboutButton;
+		private DevComponents.DotNetBar.Bar HistoryBar;
+		private DevComponents.DotNetBar.ButtonItem ExportItem;
+		private DevComponents.DotNetBar.ButtonItem ExportMDF;
+		private DevComponents.DotNetBar.ButtonItem ExportCSV;
+		private DevComponents.DotNetBar.LabelItem separatorP;
+		private DevComponents.DotNetBar.LabelItem FilePrefixLabel;
+		private DevComponents.DotNetBar.TextBoxItem PrefixBox;
 		private DevComponents.DotNetBar.SuperGrid.GridColumn gridColumn7;
 		private System.Windows.Forms.TableLayoutPanel tableLayoutPanel1;
 		private System.Windows.Forms.Timer startupTimer;
@@ -236,23 +245,22 @@ namespace EvteLio
 			this.screenMultiplier = 1f;
 			
 			
-			this.channelEntries = new List<ChannelEntry>();
 			
 			
-			this.channelVisibility = new Dictionary<string, bool>();
-			
-			
+			this.autoMinMaxByChannel = new Dictionary<string, bool>();
 			
 			
 			
 			
-			this.showGrid = true;
+			
+			
+			this.mShowXAxisGridLines = true;
 			this.showLegend = true;
 			
-			this.lineWidth = 1;
+			this.mLineThickness = 1;
 			
-			this.zoomFactor = 1;
-			this.gridColor = System.Drawing.Color.LightGray;
+			this.mCursorCount = 1;
+			this.mAxisGridLineColor = System.Drawing.Color.LightGray;
 			
 			this.autoScaleX = true;
 			this.autoScaleY = true;
@@ -288,11 +296,11 @@ namespace EvteLio
 			{
 				this.isReady = true;
 			}
-			// Settings are loaded before the file prefix is copied into filePrefixTextBox, and
+			// Settings are loaded before the file prefix is copied into PrefixBox, and
 			// before the layout and chart are restored.
-			this.LoadSettings();
+			Properties.Settings.Default.Reload();
 			
-			this.filePrefixTextBox.Text = Properties.Settings.Default.filePrefix;
+			this.PrefixBox.Text = Properties.Settings.Default.filePrefix;
 			
 			
 			// Communication is opened before the oscilloscope object is created and before
@@ -304,14 +312,14 @@ namespace EvteLio
 			
 			
 			
-			// Layout is restored from the same chartsLayoutPanel, 0 and 1 arguments that
-			// FrmMDI_FormClosing passes to SaveLayout, so what is saved on close is read back on
+			// Layout is restored from the same chartTableLayout, 0 and 1 arguments that
+			// FrmMDI_FormClosing passes to RemoveChart, so what is saved on close is read back on
 			// the next start.
-			this.RestoreLayout(this.chartsLayoutPanel, 0, 1);
+			this.AddChart(this.chartTableLayout, 0, 1);
 			
-			this.InitializeChart();
+			this.LoadUserSettings();
 			
-			this.InitializeGrid();
+			this.ApplyInterfaceTranslations();
 			
 			// A flag of 1, set above, is moved on to 2 once chart and grid initialisation has run.
 			// Any other value is left unchanged.
@@ -320,10 +328,10 @@ namespace EvteLio
 				ProjectLibrary.extern_pending_notify_flag = 2;
 			}
 			// The delegate is created once here and kept in updateCallback.
-			this.updateCallback = new UpdateUiDelegate(this.UpdateUi);
-			this.recordsGrid.PrimaryGrid.Rows.Clear();
-			// buttonItem6 starts disabled, with recordsGrid emptied just before.
-			this.buttonItem6.Enabled = false;
+			this.updateCallback = new UpdateCallback(this.StepProcessingProgress);
+			this.history.PrimaryGrid.Rows.Clear();
+			// ExportItem starts disabled, with history emptied just before.
+			this.ExportItem.Enabled = false;
 			
 			// FillComboBoxes ends by loading the device list and selecting a device, so the view
 			// is configured only after a device is chosen. AttachEventHandlers comes after both.
@@ -341,33 +349,33 @@ namespace EvteLio
 		/// </summary>
 		private void AttachEventHandlers()
 		{
-			this.comboBoxItem2.SelectedIndexChanged += this.comboBoxItem2_SelectedIndexChanged;
-			this.comboBoxItem3.SelectedIndexChanged += this.comboBoxItem3_SelectedIndexChanged;
-			this.textBoxItem2.TextChanged += this.textBoxItem2_TextChanged;
-			this.comboBoxItem1.SelectedIndexChanged += this.comboBoxItem1_SelectedIndexChanged;
-			this.stepComboBox.SelectedIndexChanged += this.stepComboBox_SelectedIndexChanged;
-			this.percentComboBox.SelectedIndexChanged += this.percentComboBox_SelectedIndexChanged;
-			this.channelsGrid.CellValueChanged += this.channelsGrid_CellValueChanged;
+			this.TriggerType.SelectedIndexChanged += this.TriggerType_Changed;
+			this.TriggerChannelNameList.SelectedIndexChanged += this.TriggerChannelName_Changed;
+			this.TriggerChannelValue.TextChanged += this.TriggerChannelValue_Changed;
+			this.BasePeriodMultiplier.SelectedIndexChanged += this.BasePeriodMultiplier_Changed;
+			this.DataPercentage.SelectedIndexChanged += this.DataPercentage_Changed;
+			this.DataPercentageAfterTrigger.SelectedIndexChanged += this.DataPercentageAfterTrigger_Changed;
+			this.channelEnablingGrid.CellValueChanged += this.OnChannelGridCellValueChanged;
 		}
 
 		private void DetachEventHandlers()
 		{
-			this.comboBoxItem2.SelectedIndexChanged -= this.comboBoxItem2_SelectedIndexChanged;
-			this.comboBoxItem3.SelectedIndexChanged -= this.comboBoxItem3_SelectedIndexChanged;
-			this.textBoxItem2.TextChanged -= this.textBoxItem2_TextChanged;
-			this.comboBoxItem1.SelectedIndexChanged -= this.comboBoxItem1_SelectedIndexChanged;
-			this.stepComboBox.SelectedIndexChanged -= this.stepComboBox_SelectedIndexChanged;
-			this.percentComboBox.SelectedIndexChanged -= this.percentComboBox_SelectedIndexChanged;
-			this.channelsGrid.CellValueChanged -= this.channelsGrid_CellValueChanged;
+			this.TriggerType.SelectedIndexChanged -= this.TriggerType_Changed;
+			this.TriggerChannelNameList.SelectedIndexChanged -= this.TriggerChannelName_Changed;
+			this.TriggerChannelValue.TextChanged -= this.TriggerChannelValue_Changed;
+			this.BasePeriodMultiplier.SelectedIndexChanged -= this.BasePeriodMultiplier_Changed;
+			this.DataPercentage.SelectedIndexChanged -= this.DataPercentage_Changed;
+			this.DataPercentageAfterTrigger.SelectedIndexChanged -= this.DataPercentageAfterTrigger_Changed;
+			this.channelEnablingGrid.CellValueChanged -= this.OnChannelGridCellValueChanged;
 		}
 
 		/// <summary>
-		/// ApplyConfiguration runs before UpdateChannelsGrid.
+		/// LoadConfiguration runs before LoadChannelConfiguration.
 		/// </summary>
 		private void InitializeView()
 		{
-			this.ApplyConfiguration();
-			this.UpdateChannelsGrid();
+			this.LoadConfiguration();
+			this.LoadChannelConfiguration();
 		}
 		/// <summary>
 		/// The step list becomes 1 followed by 10, 20, ... 100, which is 11 entries. The percent
@@ -376,21 +384,21 @@ namespace EvteLio
 		/// </summary>
 		private void FillComboBoxes()
 		{
-			this.stepComboBox.Items.Add("1");
+			this.DataPercentage.Items.Add("1");
 			for (int m = 10; m <= 100; m += 10)
 			{
-				this.stepComboBox.Items.Add(m.ToString());
+				this.DataPercentage.Items.Add(m.ToString());
 			}
 			
-			this.percentComboBox.Items.Clear();
+			this.DataPercentageAfterTrigger.Items.Clear();
 			for (int o = 10; o <= 100; o += 10)
 			{
-				this.percentComboBox.Items.Add(o.ToString());
+				this.DataPercentageAfterTrigger.Items.Add(o.ToString());
 			}
 			
 			
 			
-			// Both flags are reset before LoadDeviceList, which ends by calling SelectDevice.
+			// Both flags are reset before LoadDeviceList, which ends by calling HandleDeviceSelection.
 			ProjectLibrary.deviceIsSet = false;
 			ProjectLibrary.oscilloscopeConfigurationIsLoaded = false;
 			
@@ -406,30 +414,30 @@ namespace EvteLio
 			Size size = this.gridPanel.Size;
 			size.Width = Properties.Settings.Default.gridAndChartSliptter_SplitterDistance;
 			this.gridPanel.Size = size;
-			this.gridSplitter.Expanded = Properties.Settings.Default.gridPanelIsExpanded;
+			this.gridAndChartExpandableSplitter.Expanded = Properties.Settings.Default.gridPanelIsExpanded;
 		}
 		private void FrmMDI_FormClosing(object m, FormClosingEventArgs o)
 		{
 			
-			// Closing is refused while acquisitionTimer is running. In that case nothing below
+			// Closing is refused while reloadOperationTimer is running. In that case nothing below
 			// runs, so neither layout nor settings are saved.
-			if (this.acquisitionTimer.Enabled)
+			if (this.reloadOperationTimer.Enabled)
 			{
 				o.Cancel = true;
 				return;
 			}
 			
 			// The layout is saved before acquisition is stopped and communication is closed.
-			this.SaveLayout(this.chartsLayoutPanel, 0, 1);
+			this.RemoveChart(this.chartTableLayout, 0, 1);
 			
-			this.StopAcquisition();
+			this.SaveConfiguration();
 			
 			
 			ProjectLibrary.ChiudiComunicazione();
 			
 			// Splitter state and grid width are written and saved here, to be read back in
 			// FrmMDI_Load.
-			Properties.Settings.Default.gridPanelIsExpanded = this.gridSplitter.Expanded;
+			Properties.Settings.Default.gridPanelIsExpanded = this.gridAndChartExpandableSplitter.Expanded;
 			Properties.Settings.Default.gridAndChartSliptter_SplitterDistance = this.gridPanel.Size.Width;
 			Properties.Settings.Default.Save();
 			// Temporary files created since this session's start time are removed as the last step
@@ -438,15 +446,15 @@ namespace EvteLio
 		}
 		
 		/// <summary>
-		/// Fills deviceComboBox with the devices that have an oscilloscope and selects one. The box
+		/// Fills DeviceList with the devices that have an oscilloscope and selects one. The box
 		/// is disabled while it is being rebuilt.
 		/// </summary>
 		private void LoadDeviceList()
 		{
-			this.deviceComboBox.Enabled = false;
-			this.deviceComboBox.Text = "";
-			this.deviceComboBox.Items.Clear();
-			this.deviceComboBox.Text = "";
+			this.DeviceList.Enabled = false;
+			this.DeviceList.Text = "";
+			this.DeviceList.Items.Clear();
+			this.DeviceList.Text = "";
 			var text = ProjectLibrary.EvmeLorObj.LeggiDeviceBaseDaRegistro_WITHMultiDeviceID().Trim().ToUpper();
 			// The device saved under OscilloscopeConfiguration/DeviceBaseName is looked up, with
 			// the registry device name, trimmed and upper-cased, as the default value.
@@ -471,12 +479,12 @@ namespace EvteLio
 						var submatrixIndex = System.Convert.ToInt32(dataTable.Rows[i]["OriginalDeviceIndex"]);
 						if (ProjectLibrary.EvmeLorObj.DtbHaOscilloscopio(submatrixIndex))
 						{
-							this.deviceComboBox.Items.Add(text2);
+							this.DeviceList.Items.Add(text2);
 							// Names are compared trimmed and case-insensitively. If several rows
 							// match, the last one wins.
 							if (text2.ToUpper().Trim() == deviceFromSettings.ToUpper().Trim())
 							{
-								this.deviceComboBox.Text = text2;
+								this.DeviceList.Text = text2;
 							}
 						}
 					}
@@ -484,13 +492,13 @@ namespace EvteLio
 			}
 			// When nothing matched the saved device, the first listed device is chosen. If no
 			// device is listed, the text stays empty.
-			if (this.deviceComboBox.Items.Count > 0 && this.deviceComboBox.Text == "")
+			if (this.DeviceList.Items.Count > 0 && this.DeviceList.Text == "")
 			{
-				this.deviceComboBox.Text = this.deviceComboBox.Items[0].ToString();
+				this.DeviceList.Text = this.DeviceList.Items[0].ToString();
 			}
-			this.deviceComboBox.Enabled = true;
-			// SelectDevice is called even when the list is empty.
-			this.SelectDevice();
+			this.DeviceList.Enabled = true;
+			// HandleDeviceSelection is called even when the list is empty.
+			this.HandleDeviceSelection();
 		}
 		#endregion
 	}

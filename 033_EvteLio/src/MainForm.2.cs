@@ -20,44 +20,44 @@ namespace EvteLio
             // configuration is loaded. Otherwise every item is disabled.
             if (ProjectLibrary.deviceIsSet && ProjectLibrary.oscilloscopeConfigurationIsLoaded)
             {
-                this.timeBaseUnitItem.Enabled = true;
-                this.modeItem.Enabled = true;
-                this.UpDownDataBufferUsage.Enabled = true;
+                this.BasePeriodMultiplier.Enabled = true;
+                this.DataPercentage.Enabled = true;
+                this.DataPercentageAfterTrigger.Enabled = true;
                 // Start and Apply are allowed only for 1 to MaximumChannelCount selected channels.
                 // With a maximum of 4, selecting 0 or 5 disables both.
-                this.applyButton.Enabled = ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > 0 && !(ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > ProjectLibrary.MyOscilloscope.MaximumChannelCount);
-                this.btnStart.Enabled = ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > 0 && !(ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > ProjectLibrary.MyOscilloscope.MaximumChannelCount);
+                this.SingleRunButton.Enabled = ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > 0 && !(ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > ProjectLibrary.MyOscilloscope.MaximumChannelCount);
+                this.StartStopButton.Enabled = ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > 0 && !(ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > ProjectLibrary.MyOscilloscope.MaximumChannelCount);
                 // Shows the selected count and the maximum in the status bar label only while the
                 // limit is exceeded.
                 if (ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > ProjectLibrary.MyOscilloscope.MaximumChannelCount)
                 {
-                    this.LblMaximumChannelExceeded.Text = ElneTix.LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("TooManyChannelsSelected", new string[] { ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count.ToString(), ProjectLibrary.MyOscilloscope.MaximumChannelCount.ToString() });
-                    this.LblMaximumChannelExceeded.Visible = true;
+                    this.InfoMessage.Text = ElneTix.LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("TooManyChannelsSelected", new string[] { ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count.ToString(), ProjectLibrary.MyOscilloscope.MaximumChannelCount.ToString() });
+                    this.InfoMessage.Visible = true;
                     // Refresh repaints at once instead of waiting for the next paint message.
-                    this.LblMaximumChannelExceeded.Refresh();
-                    this.statusBar.Refresh();
+                    this.InfoMessage.Refresh();
+                    this.activationBar.Refresh();
                 }
                 else
                 {
-                    this.LblMaximumChannelExceeded.Text = "";
-                    this.LblMaximumChannelExceeded.Visible = false;
-                    this.LblMaximumChannelExceeded.Refresh();
-                    this.statusBar.Refresh();
+                    this.InfoMessage.Text = "";
+                    this.InfoMessage.Visible = false;
+                    this.InfoMessage.Refresh();
+                    this.activationBar.Refresh();
                 }
-                this.couplingItem.Enabled = true;
-                this.probeItem.Enabled = true;
-                this.thresholdItem.Enabled = true;
+                this.TriggerType.Enabled = true;
+                this.TriggerChannelNameList.Enabled = true;
+                this.TriggerChannelValue.Enabled = true;
             }
             else
             {
-                this.timeBaseUnitItem.Enabled = false;
-                this.modeItem.Enabled = false;
-                this.UpDownDataBufferUsage.Enabled = false;
-                this.applyButton.Enabled = false;
-                this.btnStart.Enabled = false;
-                this.couplingItem.Enabled = false;
-                this.probeItem.Enabled = false;
-                this.thresholdItem.Enabled = false;
+                this.BasePeriodMultiplier.Enabled = false;
+                this.DataPercentage.Enabled = false;
+                this.DataPercentageAfterTrigger.Enabled = false;
+                this.SingleRunButton.Enabled = false;
+                this.StartStopButton.Enabled = false;
+                this.TriggerType.Enabled = false;
+                this.TriggerChannelNameList.Enabled = false;
+                this.TriggerChannelValue.Enabled = false;
             }
         }
         private void LoadUserSettings()
@@ -82,27 +82,27 @@ namespace EvteLio
             switch (cursorCount)
             {
                 case 1:
-                    rBCoartype3.Checked = false;
-                    rBCoartype5.Checked = false;
-                    rBCoartype1.Checked = true;
+                    CursorWidth3.Checked = false;
+                    CursorWidth5.Checked = false;
+                    CursorWidth1.Checked = true;
                     break;
                 case 3:
-                    rBCoartype1.Checked = false;
-                    rBCoartype5.Checked = false;
-                    rBCoartype3.Checked = true;
+                    CursorWidth1.Checked = false;
+                    CursorWidth5.Checked = false;
+                    CursorWidth3.Checked = true;
                     break;
                 case 5:
-                    rBCoartype1.Checked = false;
-                    rBCoartype3.Checked = false;
-                    rBCoartype5.Checked = true;
+                    CursorWidth1.Checked = false;
+                    CursorWidth3.Checked = false;
+                    CursorWidth5.Checked = true;
                     break;
                 default:
                     // Any width other than 1, 3 or 5 is stored back as "1", so the radio buttons
                     // and the setting agree.
                     SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("Cursorwidth", new JalroTec("1"));
-                    rBCoartype3.Checked = false;
-                    rBCoartype5.Checked = false;
-                    rBCoartype1.Checked = true;
+                    CursorWidth3.Checked = false;
+                    CursorWidth5.Checked = false;
+                    CursorWidth1.Checked = true;
                     break;
             }
 
@@ -116,36 +116,36 @@ namespace EvteLio
             Int32.TryParse(SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("Cursorcount", "1").settingValue, out this.mCursorCount);
             if (this.mCursorCount == 2)
             {
-                rbNormalState.Checked = false;
-                rbSplitChartState.Checked = true;
+                cursor1ToolStripMenuItem.Checked = false;
+                cursor2ToolStripMenuItem.Checked = true;
                 this.chart.SetCursorsCount(2);
             }
             else
             {
-                rbNormalState.Checked = true;
-                rbSplitChartState.Checked = false;
+                cursor1ToolStripMenuItem.Checked = true;
+                cursor2ToolStripMenuItem.Checked = false;
                 this.chart.SetCursorsCount(1);
             }
             // bool.TryParse leaves false when it fails, so an unreadable value turns the option
             // off even where the default is true.
             bool.TryParse(SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("ChartToolTip", Boolean.TrueString).settingValue, out this.mEnableTooltips);
-            chartToolTipMenuItem.Checked = this.mEnableTooltips;
+            TTHelpMenu.Checked = this.mEnableTooltips;
             this.chart.SetToolTips(this.mEnableTooltips);
 
             bool.TryParse(SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("CurrentValuesOnChartBackground", Boolean.FalseString).settingValue, out this.mEnableCurrentValuesOnChartBackground);
-            currentValuesChartBackgroundMenuItem.Checked = this.mEnableCurrentValuesOnChartBackground;
+            ValuesOnChartBackgroundMenu.Checked = this.mEnableCurrentValuesOnChartBackground;
             this.chart.SetCurrentValuesOnChartBackground(this.mEnableCurrentValuesOnChartBackground);
 
             bool.TryParse(SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("CurrentValuesOnBalloon", Boolean.FalseString).settingValue, out this.mEnableCurrentValuesOnBalloon);
-            currentValuesBalloonMenuItem.Checked = this.mEnableCurrentValuesOnBalloon;
+            ValuesOnBalloonMenu.Checked = this.mEnableCurrentValuesOnBalloon;
             this.chart.SetCurrentValuesOnBalloon(this.mEnableCurrentValuesOnBalloon);
 
             bool.TryParse(SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("AutoSplitPosition", Boolean.TrueString).settingValue, out this.mEnableAutoSplitPosition);
-            autoSplitPositionMenuItem.Checked = this.mEnableAutoSplitPosition;
+            AutoSplitPositionMenu.Checked = this.mEnableAutoSplitPosition;
             this.chart.SetAutoSplitPosition(this.mEnableAutoSplitPosition);
 
             bool.TryParse(SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("ApplySavedChannelProperties", Boolean.TrueString).settingValue, out this.mEnableSavedChannelProperties);
-            applySavedChannelPropertiesMenuItem.Checked = this.mEnableSavedChannelProperties;
+            ApplySavedChannelPropertiesMenu.Checked = this.mEnableSavedChannelProperties;
             this.chart.SetApplySavedChannelProperties(this.mEnableSavedChannelProperties);
 
             // The colour is stored as an OLE integer in text. Light gray (211,211,211) is stored
@@ -161,10 +161,10 @@ namespace EvteLio
             { }
             this.chart.AxisGridLineColor = this.mAxisGridLineColor;
             bool.TryParse(SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("ShowXAxisGridLines", Boolean.TrueString).settingValue, out this.mShowXAxisGridLines);
-            showXAxisGridMenuItem.Checked = this.mShowXAxisGridLines;
+            showXAxisGridLinesMenu.Checked = this.mShowXAxisGridLines;
             this.chart.ShowXAxisGridLines = this.mShowXAxisGridLines;
             bool.TryParse(SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("ShowYAxesGridLines", Boolean.TrueString).settingValue, out this.mShowYAxesGridLines);
-            showYAxesGridMenuItem.Checked = this.mShowYAxesGridLines;
+            showYAxesGridLinesMenu.Checked = this.mShowYAxesGridLines;
             this.chart.ShowYAxesGridLines = this.mShowYAxesGridLines;
             // The grid lines are regenerated after colour and visibility are set, so both settings
             // appear in one rebuild.
@@ -177,47 +177,47 @@ namespace EvteLio
         {
             // Cursors and printing are available only while the chart holds at least one series.
             Boolean willBeVisible = (this.chart.GetSeriesCount() > 0);
-            this.cursorsMenuItem.Visible = willBeVisible;
-            this.printMenuItem.Enabled = willBeVisible;
+            this.CursorsMenuItem.Visible = willBeVisible;
+            this.PrintToolStripMenuItem.Enabled = willBeVisible;
             // Export is offered only for a chart with a single side.
-            this.exportMenuItem.Enabled = willBeVisible && (this.chart.GetSideCount() == 1);
+            this.ExportToolStripMenuItem.Enabled = willBeVisible && (this.chart.GetSideCount() == 1);
             // CSV export and the horizontal median need the same three conditions that the
             // tooltips below list one by one.
-            this.exportCsvMenuItem.Enabled = (this.chart.Duration[0] > 0) && (this.chart.AllChannelsHaveTheSameSamplingRate()) && (this.chart.SamplignTimesAreAlignedCode());
-            this.btnMedianHorizontal.Enabled = (this.chart.Duration[0] > 0) && (this.chart.AllChannelsHaveTheSameSamplingRate()) && (this.chart.SamplignTimesAreAlignedCode());
+            this.ExportToCsvFileToolStripMenuItem.Enabled = (this.chart.Duration[0] > 0) && (this.chart.AllChannelsHaveTheSameSamplingRate()) && (this.chart.SamplignTimesAreAlignedCode());
+            this.ExportToMDFFileToolStripMenuItem.Enabled = (this.chart.Duration[0] > 0) && (this.chart.AllChannelsHaveTheSameSamplingRate()) && (this.chart.SamplignTimesAreAlignedCode());
             if (this.chart != null)
             {
                 // Each numbered line shows one export condition with its check symbol, so the user
                 // can see which one blocks the action.
-                this.exportCsvMenuItem.ToolTipText = "1) " + ElneTix.LanguageAndUIStaticClass.Tooltip_tr("samplingtimesaredefined") + " : " + ProjectLibrary.checkSymbol((this.chart.Duration[0] > 0)) + Environment.NewLine +
+                this.ExportToCsvFileToolStripMenuItem.ToolTipText = "1) " + ElneTix.LanguageAndUIStaticClass.Tooltip_tr("samplingtimesaredefined") + " : " + ProjectLibrary.checkSymbol((this.chart.Duration[0] > 0)) + Environment.NewLine +
                                                      "2) " + ElneTix.LanguageAndUIStaticClass.Tooltip_tr("allchannelshavethesamesamplingrate") + " : " + ProjectLibrary.checkSymbol(this.chart.AllChannelsHaveTheSameSamplingRate()) + Environment.NewLine +
                                                      "3) " + ElneTix.LanguageAndUIStaticClass.Tooltip_tr("samplingtimesarealigned") + " : " + ProjectLibrary.checkSymbol(this.chart.SamplignTimesAreAlignedCode());
             }
             if (this.chart != null)
             {
-                this.exportEblMenuItem.ToolTipText = "1) " + ElneTix.LanguageAndUIStaticClass.Tooltip_tr("samplingtimesaredefined") + " : " + ProjectLibrary.checkSymbol((this.chart.Duration[0] > 0)) + Environment.NewLine +
+                this.ExportToEBLfileToolStripMenuItem.ToolTipText = "1) " + ElneTix.LanguageAndUIStaticClass.Tooltip_tr("samplingtimesaredefined") + " : " + ProjectLibrary.checkSymbol((this.chart.Duration[0] > 0)) + Environment.NewLine +
                                                        "2) " + ElneTix.LanguageAndUIStaticClass.Tooltip_tr("allchannelshavethesamesamplingrate") + " : " + ProjectLibrary.checkSymbol(this.chart.AllChannelsHaveTheSameSamplingRate()) + Environment.NewLine +
                                                        "3) " + ElneTix.LanguageAndUIStaticClass.Tooltip_tr("samplingtimesarealigned") + " : " + ProjectLibrary.checkSymbol(this.chart.SamplignTimesAreAlignedCode());
             }
             if (this.chart != null)
             {
-                this.btnMedianHorizontal.ToolTipText = "1) " + ElneTix.LanguageAndUIStaticClass.Tooltip_tr("samplingtimesaredefined") + " : " + ProjectLibrary.checkSymbol((this.chart.Duration[0] > 0)) + Environment.NewLine +
+                this.ExportToMDFFileToolStripMenuItem.ToolTipText = "1) " + ElneTix.LanguageAndUIStaticClass.Tooltip_tr("samplingtimesaredefined") + " : " + ProjectLibrary.checkSymbol((this.chart.Duration[0] > 0)) + Environment.NewLine +
                                                        "2) " + ElneTix.LanguageAndUIStaticClass.Tooltip_tr("allchannelshavethesamesamplingrate") + " : " + ProjectLibrary.checkSymbol(this.chart.AllChannelsHaveTheSameSamplingRate()) + Environment.NewLine +
                                                        "3) " + ElneTix.LanguageAndUIStaticClass.Tooltip_tr("samplingtimesarealigned") + " : " + ProjectLibrary.checkSymbol(this.chart.SamplignTimesAreAlignedCode());
             }
             if (this.chart != null)
             {
                 // 2D export adds a fourth condition: no float channel.
-                this.export2DMenuItem.ToolTipText = "1) " + ElneTix.LanguageAndUIStaticClass.Tooltip_tr("samplingtimesaredefined") + " : " + ProjectLibrary.checkSymbol((this.chart.Duration[0] > 0)) + Environment.NewLine +
+                this.ExportTo2DFormatToolStripMenuItem.ToolTipText = "1) " + ElneTix.LanguageAndUIStaticClass.Tooltip_tr("samplingtimesaredefined") + " : " + ProjectLibrary.checkSymbol((this.chart.Duration[0] > 0)) + Environment.NewLine +
                                                    "2) " + ElneTix.LanguageAndUIStaticClass.Tooltip_tr("allchannelshavethesamesamplingrate") + " : " + ProjectLibrary.checkSymbol(this.chart.AllChannelsHaveTheSameSamplingRate()) + Environment.NewLine +
                                                    "3) " + ElneTix.LanguageAndUIStaticClass.Tooltip_tr("samplingtimesarealigned") + " : " + ProjectLibrary.checkSymbol(this.chart.SamplignTimesAreAlignedCode()) + Environment.NewLine +
                                                    "4) " + ElneTix.LanguageAndUIStaticClass.Tooltip_tr("nofloatchannel") + " : " + ProjectLibrary.checkSymbol(this.chart.NoFloatChannel());
             }
             // The zoom count includes the starting view, so count - 1 is the number of steps that
             // can be undone. A count of 3 shows "(2)".
-            this.previousZoomMenuItem.Visible = this.chart.ZoomHandler.GetZoomCount() > 1;
-            this.previousZoomMenuItem.Text = ElneTix.LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("PreviousZoom") + "(" + (this.chart.ZoomHandler.GetZoomCount() - 1).ToString() + ")";
-            this.zoomOutMenuItem.Visible = this.chart.ZoomHandler.GetZoomCount() > 1;
+            this.pz.Visible = this.chart.ZoomHandler.GetZoomCount() > 1;
+            this.pz.Text = ElneTix.LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("PreviousZoom") + "(" + (this.chart.ZoomHandler.GetZoomCount() - 1).ToString() + ")";
+            this.ZoomOutToolStripMenuItem.Visible = this.chart.ZoomHandler.GetZoomCount() > 1;
         }
         private void OnWhiteBackgroundClicked(Object sender, System.EventArgs e)
         {
@@ -225,8 +225,8 @@ namespace EvteLio
         }
         private void SetWhiteBackground()
         {
-            this.whiteBackgroundMenuItem.Checked = true;
-            this.blackBackgroundMenuItem.Checked = false;
+            this.WhiteBackgroundMenu.Checked = true;
+            this.BlackBackgroundMenu.Checked = false;
             // SetBackgroundColor takes no colour, so this setting is the only record of which
             // background was picked.
             SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("WhiteBackground", new JalroTec(Boolean.TrueString));
@@ -238,8 +238,8 @@ namespace EvteLio
         }
         private void SetDarkBackground()
         {
-            this.blackBackgroundMenuItem.Checked = true;
-            this.whiteBackgroundMenuItem.Checked = false;
+            this.BlackBackgroundMenu.Checked = true;
+            this.WhiteBackgroundMenu.Checked = false;
             SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("WhiteBackground", new JalroTec(Boolean.FalseString));
             this.chart.SetBackgroundColor();
         }
@@ -250,8 +250,8 @@ namespace EvteLio
         private void SetCommonLayout()
         {
             // The file and common layout items are kept mutually exclusive.
-            this.layoutCatalogFileMenuItem.Checked = false;
-            this.layoutCatalogCommonMenuItem.Checked = true;
+            this.FileBasedLayoutListMenu.Checked = false;
+            this.CommonLayoutListMenu.Checked = true;
             SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("CommonLayout", new JalroTec(Boolean.TrueString));
         }
 
@@ -260,7 +260,7 @@ namespace EvteLio
         private void OnRunRequested(System.Object sender, System.EventArgs e)
         {
             // A run request is ignored while the save item is disabled.
-            if (this.saveItem.Enabled == false)
+            if (this.DeviceList.Enabled == false)
             {
                 return;
             }
@@ -270,21 +270,21 @@ namespace EvteLio
         {
             // Changing the enabled flag or the auto scale reloads the channel configuration. The
             // grid is disabled meanwhile so it takes no input during the reload.
-            if (this.channelGrid.PrimaryGrid.Columns[e.GridCell.ColumnIndex].Name == "EnabledChannel" || this.channelGrid.PrimaryGrid.Columns[e.GridCell.ColumnIndex].Name == "AutoScale")
+            if (this.channelEnablingGrid.PrimaryGrid.Columns[e.GridCell.ColumnIndex].Name == "EnabledChannel" || this.channelEnablingGrid.PrimaryGrid.Columns[e.GridCell.ColumnIndex].Name == "AutoScale")
             {
-                this.channelGrid.Enabled = false;
+                this.channelEnablingGrid.Enabled = false;
                 this.LoadChannelConfiguration();
-                this.channelGrid.Enabled = true;
+                this.channelEnablingGrid.Enabled = true;
             }
             // Only a change of the enabled flag alters the channel selection.
-            if (this.channelGrid.PrimaryGrid.Columns[e.GridCell.ColumnIndex].Name == "EnabledChannel")
+            if (this.channelEnablingGrid.PrimaryGrid.Columns[e.GridCell.ColumnIndex].Name == "EnabledChannel")
             {
-                this.RefreshChannelSelection();
+                this.UpdateToolbarEnabledState();
             }
             // Any cell change drops the recorded rows and disables Clear, since they belong to the
             // previous configuration.
-            this.recordGrid.PrimaryGrid.Rows.Clear();
-            this.clearButton.Enabled = false;
+            this.history.PrimaryGrid.Rows.Clear();
+            this.ExportItem.Enabled = false;
         }
         private void OnStartAcquisitionClicked(object sender, System.EventArgs e)
         {
@@ -294,11 +294,11 @@ namespace EvteLio
             this.SendConfigurationToDevice();
             // An enabled refresh timer after the send is taken to mean that acquisition is
             // running. Apply is then locked and the button turns into Stop.
-            if (this.refreshTimer.Enabled)
+            if (this.reloadOperationTimer.Enabled)
             {
-                this.applyButton.Enabled = false;
-                this.btnStart.Symbol = "\uF04D";
-                this.btnStart.Text = "Stop";
+                this.SingleRunButton.Enabled = false;
+                this.StartStopButton.Symbol = "\uF04D";
+                this.StartStopButton.Text = "Stop";
             }
         }
 
@@ -306,7 +306,7 @@ namespace EvteLio
         {
             // The same button starts and stops. While the refresh timer runs, this call only
             // raises stopRequested and sends nothing to the device.
-            if (this.refreshTimer.Enabled)
+            if (this.reloadOperationTimer.Enabled)
             {
                 this.stopRequested = true;
                 return;
@@ -328,24 +328,24 @@ namespace EvteLio
             if (XA_PeriodeChVal == "#")
             {
                 ProjectLibrary.OscilloscopeErrorList.Add(ProjectLibrary.OscilloscopeError.UnableToCommunicateWithTheDevice);
-                this.timeBaseValueItem.Text = "#";
+                this.BasePeriod.Text = "#";
             }
             else
             {
                 // The period is divided by 1000 before formatting, so a read value of 2500 is
                 // formatted from 2.5, with "." as the decimal separator whatever the culture.
-                this.timeBaseValueItem.Text = StringModule.NUM_to_STRINGA_decimali_significativi((Convert.ToDouble(XA_PeriodeChVal) / 1000.0), 2, ".");
+                this.BasePeriod.Text = StringModule.NUM_to_STRINGA_decimali_significativi((Convert.ToDouble(XA_PeriodeChVal) / 1000.0), 2, ".");
             }
             // With no selection SelectedIndex is -1, and the byte cast turns that into 255, since
             // C# casts are unchecked by default.
-            if (!ProjectLibrary.MyOscilloscope.SendTrigger(this.probeItem.Text, (byte)this.couplingItem.SelectedIndex, this.thresholdItem.Text))
+            if (!ProjectLibrary.MyOscilloscope.SendTrigger(this.TriggerChannelNameList.Text, (byte)this.TriggerType.SelectedIndex, this.TriggerChannelValue.Text))
             {
                 ProjectLibrary.ShowErrors(this);
                 return;
             }
             // Convert.ToInt32 throws FormatException if any of these three texts is empty or not a
             // whole number.
-            ProjectLibrary.MyOscilloscope.SendPeriodAndDataBufferUsage(Convert.ToInt32(this.timeBaseUnitItem.Text), Convert.ToInt32(this.modeItem.Text), Convert.ToInt32(this.itemLabelPostTrigger.Text));
+            ProjectLibrary.MyOscilloscope.SendPeriodAndDataBufferUsage(Convert.ToInt32(this.BasePeriodMultiplier.Text), Convert.ToInt32(this.DataPercentage.Text), Convert.ToInt32(this.DataPercentageAfterTrigger.Text));
             // Each send runs only if the one before it succeeded: trigger first, then period and
             // buffer usage, then the channel list.
             if (!ProjectLibrary.MyOscilloscope.SendAcquiredChannelsList())
@@ -378,9 +378,9 @@ namespace EvteLio
             this.chart.PerformProgrammaticMainChartXRange(startXView, stopXView);
             // The menu is updated after the removal, so it hides once only the starting view is
             // left.
-            this.previousZoomMenuItem.Visible = this.chart.ZoomHandler.GetZoomCount() > 1;
-            this.previousZoomMenuItem.Text = ElneTix.LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("PreviousZoom") + "(" + (this.chart.ZoomHandler.GetZoomCount() - 1).ToString() + ")";
-            this.zoomOutMenuItem.Visible = this.chart.ZoomHandler.GetZoomCount() > 1;
+            this.pz.Visible = this.chart.ZoomHandler.GetZoomCount() > 1;
+            this.pz.Text = ElneTix.LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("PreviousZoom") + "(" + (this.chart.ZoomHandler.GetZoomCount() - 1).ToString() + ")";
+            this.ZoomOutToolStripMenuItem.Visible = this.chart.ZoomHandler.GetZoomCount() > 1;
         }
         private void OnResetViewClicked(System.Object sender, System.EventArgs e)
         {
@@ -391,9 +391,9 @@ namespace EvteLio
         {
             // The count is read from the chart that raised the event, which must be an EFIChart or
             // the cast throws.
-            this.previousZoomMenuItem.Visible = ((EFIChart)sender).ZoomHandler.GetZoomCount() > 1;
-            this.previousZoomMenuItem.Text = ElneTix.LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("PreviousZoom") + "(" + (((EFIChart)sender).ZoomHandler.GetZoomCount() - 1).ToString() + ")";
-            this.zoomOutMenuItem.Visible = ((EFIChart)sender).ZoomHandler.GetZoomCount() > 1;
+            this.pz.Visible = ((EFIChart)sender).ZoomHandler.GetZoomCount() > 1;
+            this.pz.Text = ElneTix.LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("PreviousZoom") + "(" + (((EFIChart)sender).ZoomHandler.GetZoomCount() - 1).ToString() + ")";
+            this.ZoomOutToolStripMenuItem.Visible = ((EFIChart)sender).ZoomHandler.GetZoomCount() > 1;
         }
         private void OnApplyLayoutClicked(System.Object sender, System.EventArgs e)
         {
@@ -519,7 +519,7 @@ namespace EvteLio
         {
             // Unlike the other toggles, this one follows the menu item's Checked state instead of
             // flipping the field.
-            if (this.chartToolTipMenuItem.Checked == true)
+            if (this.TTHelpMenu.Checked == true)
             {
                 this.mEnableTooltips = true;
                 SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("ChartToolTip", new JalroTec(Boolean.TrueString));
@@ -538,9 +538,9 @@ namespace EvteLio
         /// </summary>
         private void OnCursorWidth1Clicked(System.Object sender, System.EventArgs e)
         {
-            this.rBCoartype3.Checked = false;
-            this.rBCoartype5.Checked = false;
-            this.rBCoartype1.Checked = true;
+            this.CursorWidth3.Checked = false;
+            this.CursorWidth5.Checked = false;
+            this.CursorWidth1.Checked = true;
             this.mLineThickness = 1;
             // The width is saved before the cursors are rebuilt with it.
             SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("Cursorwidth", new JalroTec(this.mLineThickness));
@@ -548,18 +548,18 @@ namespace EvteLio
         }
         private void OnCursorWidth3Clicked(System.Object sender, System.EventArgs e)
         {
-            this.rBCoartype1.Checked = false;
-            this.rBCoartype5.Checked = false;
-            this.rBCoartype3.Checked = true;
+            this.CursorWidth1.Checked = false;
+            this.CursorWidth5.Checked = false;
+            this.CursorWidth3.Checked = true;
             this.mLineThickness = 3;
             SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("Cursorwidth", new JalroTec(this.mLineThickness));
             this.chart.RigeneraCursori(this.mLineThickness);
         }
         private void OnCursorWidth5Clicked(System.Object sender, System.EventArgs e)
         {
-            this.rBCoartype1.Checked = false;
-            this.rBCoartype3.Checked = false;
-            this.rBCoartype5.Checked = true;
+            this.CursorWidth1.Checked = false;
+            this.CursorWidth3.Checked = false;
+            this.CursorWidth5.Checked = true;
             this.mLineThickness = 5;
             SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("Cursorwidth", new JalroTec(this.mLineThickness));
             this.chart.RigeneraCursori(this.mLineThickness);
@@ -571,12 +571,12 @@ namespace EvteLio
         }
         private void SetSingleCursorMode()
         {
-            this.rbSplitChartState.Checked = false;
-            this.rbNormalState.Checked = true;
+            this.cursor2ToolStripMenuItem.Checked = false;
+            this.cursor1ToolStripMenuItem.Checked = true;
             this.chart.SetCursorsCount(1);
             // The offset between X values needs two cursors, so it is disabled in single cursor
             // mode.
-            this.offsetBetweenXValuesMenuItem.Enabled = false;
+            this.offsetBetween2XValuesToolStripMenuItem.Enabled = false;
             // The stored count is read back by LoadUserSettings, where only 2 means two cursors.
             SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("Cursorcount", new JalroTec(1));
         }
@@ -587,11 +587,11 @@ namespace EvteLio
         }
         private void SetDualCursorMode()
         {
-            this.rbSplitChartState.Checked = true;
-            this.rbNormalState.Checked = false;
+            this.cursor2ToolStripMenuItem.Checked = true;
+            this.cursor1ToolStripMenuItem.Checked = false;
             this.chart.SetCursorsCount(2);
             // Two cursors make the offset between X values available.
-            this.offsetBetweenXValuesMenuItem.Enabled = true;
+            this.offsetBetween2XValuesToolStripMenuItem.Enabled = true;
             SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("Cursorcount", new JalroTec(2));
         }
         private void OnPrintClicked(System.Object sender, System.EventArgs e)

@@ -30,7 +30,7 @@ namespace EvteLio
 
 		void OnExportCsvClick(object sender, EventArgs e)
 		{
-			chart.ExportToCSVFile(includeHeaderMenuItem.Checked, "", false);
+			chart.ExportToCSVFile(ExportToCsvFileToolStripMenuItem.Checked, "", false);
 
 		}
 
@@ -144,7 +144,7 @@ namespace EvteLio
 			// goes on. Invoke is synchronous, so each pass waits for the UI update.
 			while (true)
 			{
-				if (acquisitionWorker.CancellationPending)
+				if (downloadingBackgroundWorker.CancellationPending)
 				{
 					// Stopping tells OnAcquisitionCompleted not to read memory after a cancel.
 					workerState = WorkerState.Stopping;
@@ -190,11 +190,11 @@ namespace EvteLio
 		{
 			if (stopRequested == true)
 			{
-				if (acquisitionWorker != null)
+				if (downloadingBackgroundWorker != null)
 				{
-					if (acquisitionWorker.IsBusy)
+					if (downloadingBackgroundWorker.IsBusy)
 					{
-						acquisitionWorker.CancelAsync();
+						downloadingBackgroundWorker.CancelAsync();
 					}
 					else
 					{
@@ -222,7 +222,7 @@ namespace EvteLio
 							// handler sees it.
 							workerState = WorkerState.Running;
 
-							acquisitionWorker.RunWorkerAsync();
+							downloadingBackgroundWorker.RunWorkerAsync();
 
 						}
 						else
@@ -252,70 +252,70 @@ namespace EvteLio
 			records = new List<AcquisitionRecord>();
 
 			// svuoto le righe
-			recordGrid.PrimaryGrid.Rows.Clear();
+			history.PrimaryGrid.Rows.Clear();
 
-			clearButton.Enabled = false;
-			r7BQuQ0xcus.Enabled = false;
+			ExportItem.Enabled = false;
+			channelEnablingGrid.Enabled = false;
 
-			saveItem.Enabled = false;
-			openButton.Enabled = false;
+			DeviceList.Enabled = false;
+			RefreshButton.Enabled = false;
 
-			timeBaseUnitItem.Enabled = false;
-			modeItem.Enabled = false;
-			iRPQursuvt3.Enabled = false;
-			couplingItem.Enabled = false;
-			probeItem.Enabled = false;
-			thresholdItem.Enabled = false;
+			BasePeriodMultiplier.Enabled = false;
+			DataPercentage.Enabled = false;
+			DataPercentageAfterTrigger.Enabled = false;
+			TriggerType.Enabled = false;
+			TriggerChannelNameList.Enabled = false;
+			TriggerChannelValue.Enabled = false;
 
-			recordCountLabel.Text = "0";
-			elapsedLabel.Text = "0s";
+			labelCounter.Text = "0";
+			labelPeriod.Text = "0s";
 
 			recordCount = 0;
 
-			recordCountLabel.Visible = true;
-			elapsedLabel.Visible = true;
+			labelCounter.Visible = true;
+			labelPeriod.Visible = true;
 
-			progressItem.Visible = true;
-			progressItem.Refresh();
+			downloadingProgressCircle.Visible = true;
+			downloadingProgressCircle.Refresh();
 
-			statusBar.RecalcLayout();
-			statusBar.Refresh();
+			activationBar.RecalcLayout();
+			activationBar.Refresh();
 
 			// EndAcquisitionUi stops this stopwatch, so it must exist before an acquisition ends.
 			elapsedTimer = new Stopwatch();
 			elapsedTimer.Start();
 
-			refreshTimer.Enabled = true;
+			reloadOperationTimer.Enabled = true;
 		}
 
 		private void EndAcquisitionUi()
 		{
 			// fermo il tickometro
-			recordCountLabel.Visible = false;
-			elapsedLabel.Visible = false;
+			labelCounter.Visible = false;
+			labelPeriod.Visible = false;
 			recordCount = 0;
-			progressItem.Visible = false;
-			progressItem.Refresh();
-			statusBar.RecalcLayout();
-			statusBar.Refresh();
+			downloadingProgressCircle.Visible = false;
+			downloadingProgressCircle.Refresh();
+			activationBar.RecalcLayout();
+			activationBar.Refresh();
 			elapsedTimer.Stop();
-			refreshTimer.Enabled = false;
+			reloadOperationTimer.Enabled = false;
 
 			// restituisco il controllo dei parametri
-			r7BQuQ0xcus.Enabled = true;
+			channelEnablingGrid.Enabled = true;
 
-			saveItem.Enabled = true;
-			openButton.Enabled = true;
+			DeviceList.Enabled = true;
+			RefreshButton.Enabled = true;
 
-			timeBaseUnitItem.Enabled = true;
-			modeItem.Enabled = true;
-			iRPQursuvt3.Enabled = true;
-			couplingItem.Enabled = true;
-			probeItem.Enabled = true;
-			thresholdItem.Enabled = true;
+			BasePeriodMultiplier.Enabled = true;
+			DataPercentage.Enabled = true;
+			DataPercentageAfterTrigger.Enabled = true;
+			TriggerType.Enabled = true;
+			TriggerChannelNameList.Enabled = true;
+			TriggerChannelValue.Enabled = true;
 
-			L9QQulvQUWa.Symbol = "\uF04B";
-			L9QQulvQUWa.Text = "Start";
+			StartStopButton.Symbol = "\uF04B";
+			StartStopButton.Text = "Start";
 
 			workerState = WorkerState.Idle;
 
@@ -332,9 +332,9 @@ namespace EvteLio
 			UpdateChartStatusItems();
 
 			// Start and Apply are enabled only with 1 to MaximumChannelCount channels selected.
-			applyButton.Enabled = ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > 0
+			SingleRunButton.Enabled = ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > 0
 				&& !(ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > ProjectLibrary.MyOscilloscope.MaximumChannelCount);
-			L9QQulvQUWa.Enabled = ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > 0
+			StartStopButton.Enabled = ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > 0
 				&& !(ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.Count > ProjectLibrary.MyOscilloscope.MaximumChannelCount);
 		}
 
@@ -342,13 +342,13 @@ namespace EvteLio
 		{
 			isReadingData = true;
 
-			progressItem.Value = 0;
-			progressItem.Refresh();
+			downloadingProgressCircle.Value = 0;
+			downloadingProgressCircle.Refresh();
 
 			ReadRecordMemory();
 
-			progressItem.Value = 0;
-			progressItem.Refresh();
+			downloadingProgressCircle.Value = 0;
+			downloadingProgressCircle.Refresh();
 
 			isReadingData = false;
 		}
@@ -434,7 +434,7 @@ namespace EvteLio
 			// The period is the time base value times the unit factor, divided by 1e6, and both
 			// are parsed with the current culture. A value of 10 with factor 1000 gives 0.01 s,
 			// which is 100 samples per second. A zero period gives an infinite rate.
-			double samplePeriod = System.Convert.ToDouble(timeBaseValueItem.Text) * System.Convert.ToDouble(timeBaseUnitItem.Text) / 1000000;
+			double samplePeriod = System.Convert.ToDouble(BasePeriod.Text) * System.Convert.ToDouble(BasePeriodMultiplier.Text) / 1000000;
 
 			double sampleRate = 1 / samplePeriod;
 
@@ -541,20 +541,20 @@ namespace EvteLio
 			{
 				// ho raggiunto il limite di 50 elementi quindi tolgo il primo prima di fare la add
 				records.RemoveAt(0);
-				recordGrid.PrimaryGrid.Rows.RemoveAt(0);
+				history.PrimaryGrid.Rows.RemoveAt(0);
 			}
 
 			records.Add(aD);
 
-			if (recordCountLabel.Visible == false)
+			if (labelCounter.Visible == false)
 			{
-				recordCountLabel.Visible = true;
+				labelCounter.Visible = true;
 			}
 
 
-			if (elapsedLabel.Visible == false)
+			if (labelPeriod.Visible == false)
 			{
-				elapsedLabel.Visible = true;
+				labelPeriod.Visible = true;
 			}
 
 
@@ -562,24 +562,24 @@ namespace EvteLio
 			// recordCount keeps growing past 50, so after trimming the Index column no longer
 			// equals the row position.
 			recordCount++;
-			recordCountLabel.Text = " | " + recordCount.ToString();
+			labelCounter.Text = " | " + recordCount.ToString();
 
 			// ora bisogna aggiornare anche la barra di sinistra
 
-			GridRow dataTableNewRow = recordGrid.PrimaryGrid.NewRow();
+			GridRow dataTableNewRow = history.PrimaryGrid.NewRow();
 			dataTableNewRow["Index"].Value = recordCount;
 			dataTableNewRow["DateAndTime"].Value = readingTime.ToString("yyyy/MM/dd HH:mm:ss.fff");
 
-			recordGrid.PrimaryGrid.Rows.Add(dataTableNewRow);
+			history.PrimaryGrid.Rows.Add(dataTableNewRow);
 
-			clearButton.Enabled = (recordGrid.PrimaryGrid.Rows.Count > 0);
+			ExportItem.Enabled = (history.PrimaryGrid.Rows.Count > 0);
 
 			// aggiorno qui il tempo trascorso
 			elapsedTimer.Stop();
 
 			double elapsedTime = elapsedTimer.ElapsedMilliseconds;
 
-			elapsedLabel.Text = " | " + (elapsedTime / 1000).ToString("0.000") + "s";
+			labelPeriod.Text = " | " + (elapsedTime / 1000).ToString("0.000") + "s";
 
 			elapsedTimer.Reset();
 			elapsedTimer.Start();
@@ -745,7 +745,7 @@ namespace EvteLio
 
 			chart.RegenChartSeriesAndAxesVisibility_WithChartUpdate();
 
-			AfterRecordShown();
+			UpdateChartStatusItems();
 		}
 
 		private void OnEmptyHandler(object sender, EventArgs e)
@@ -756,7 +756,7 @@ namespace EvteLio
 		{
 			// BeginAcquisitionUi disables this item during an acquisition. The check keeps device
 			// selection from running then.
-			if (!saveItem.Enabled) return;
+			if (!DeviceList.Enabled) return;
 
 			HandleDeviceSelection();
 		}
@@ -774,20 +774,20 @@ namespace EvteLio
 			// quando seleziono una riga della griglia a sinistra mostro nel grafico
 			// l'acquisizione corrispondente
 
-			if (!refreshTimer.Enabled)
+			if (!reloadOperationTimer.Enabled)
 			{
 				int i = -1;
-				if (recordGrid.PrimaryGrid.ActiveRow != null)
+				if (history.PrimaryGrid.ActiveRow != null)
 				{
-					i = recordGrid.PrimaryGrid.ActiveRow.Index;
+					i = history.PrimaryGrid.ActiveRow.Index;
 				}
-				else if (recordGrid.PrimaryGrid.ActiveCell != null)
+				else if (history.PrimaryGrid.ActiveCell != null)
 				{
-					i = recordGrid.PrimaryGrid.ActiveCell.RowIndex;
+					i = history.PrimaryGrid.ActiveCell.RowIndex;
 				}
 
 				if (i > -1 &&
-					i < recordGrid.PrimaryGrid.Rows.Count
+					i < history.PrimaryGrid.Rows.Count
 
 					&& i < records.Count)
 				{
@@ -820,25 +820,25 @@ namespace EvteLio
 
 			SendConfigurationToDevice();
 
-			L9QQulvQUWa.Enabled = !refreshTimer.Enabled;
+			StartStopButton.Enabled = !reloadOperationTimer.Enabled;
 		}
 
 		private void OpenSelectedRecord()
 		{
-			if (!refreshTimer.Enabled)
+			if (!reloadOperationTimer.Enabled)
 			{
 				int index = -1;
-				if (recordGrid.PrimaryGrid.ActiveRow != null)
+				if (history.PrimaryGrid.ActiveRow != null)
 				{
-					index = recordGrid.PrimaryGrid.ActiveRow.Index;
+					index = history.PrimaryGrid.ActiveRow.Index;
 				}
-				else if (recordGrid.PrimaryGrid.ActiveCell != null)
+				else if (history.PrimaryGrid.ActiveCell != null)
 				{
-					index = recordGrid.PrimaryGrid.ActiveCell.RowIndex;
+					index = history.PrimaryGrid.ActiveCell.RowIndex;
 				}
 
 				if (index > -1
-					&& index < recordGrid.PrimaryGrid.Rows.Count
+					&& index < history.PrimaryGrid.Rows.Count
 					&& index < records.Count)
 				{
 					try
@@ -846,7 +846,7 @@ namespace EvteLio
 						string mdfName;
 						// The timestamp text becomes a file name by replacing '/', '.' and ':'
 						// with '_'. The export takes what the chart currently shows.
-						mdfName = (string)((GridRow)recordGrid.PrimaryGrid.Rows[index]).Cells[dateTimeColumn].Value;
+						mdfName = (string)((GridRow)history.PrimaryGrid.Rows[index]).Cells[DateAndTime].Value;
 						mdfName = mdfName.Replace("/", "_");
 						mdfName = mdfName.Replace(".", "_");
 						mdfName = mdfName.Replace(":", "_");

@@ -49,5 +49,8 @@ namespace EvteLio
 		}
 
 		private delegate void UpdateCallback();
+
+		/// <summary>State of the acquisition loop that the acquisition timer drives.</summary>
+		private enum WorkerState { Idle, Running, Stopping }
 	}
 }

@@ -33,101 +33,101 @@ namespace EvteLio
 		{
 			// Each key is looked up in the interface translation table; the keys must match its
 			// entries exactly.
-			fileMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("File");
+			FileToolStripMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("File");
 
-			openQuickMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Open_Q");
-			openQuickChannelsMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Open_Q_ChannelSelection");
-			menuItemOpen.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Open");
+			OpenMenu_Quick.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Open_Q");
+			OpenMenu_Quick_Select_Channels.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Open_Q_ChannelSelection");
+			OpenMenu.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Open");
 			
-			openCompareQuickMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("OpenCompare_Q");
-			openCompareQuickChannelsMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("OpenCompare_Q_ChannelSelection");
-			openCompareMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("OpenCompare");
-			closeCompareMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("CloseCompare");
+			OpenFileForComparisonMenu_Quick.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("OpenCompare_Q");
+			OpenFileForComparisonMenu_Quick_Select_Channels.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("OpenCompare_Q_ChannelSelection");
+			OpenFileForComparisonMenu.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("OpenCompare");
+			CloseComparisonFileMenu.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("CloseCompare");
 			
-			printMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Print");
+			PrintToolStripMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Print");
 			
-			exportMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Export");
-			exportTcMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ExportTC");
-			exportImageMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ExportImage");
-			exportCsvMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ExportCSV");
-			exportEblMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ExportEBL");
-			menuItemChartExportMDF.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ExportMDF");
-			export2DMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Export2D");
+			ExportToolStripMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Export");
+			ExportOptionsIncludedInTheChartingLibraryToolStripMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ExportTC");
+			ExportImage.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ExportImage");
+			ExportToCsvFileToolStripMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ExportCSV");
+			ExportToEBLfileToolStripMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ExportEBL");
+			ExportToMDFFileToolStripMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ExportMDF");
+			ExportTo2DFormatToolStripMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Export2D");
 			
-			exitMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Exit");
+			ExitToolStripMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Exit");
 
-			previousZoomMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("PreviousZoom");
-			zoomOutMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ZoomOut");
+			pz.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("PreviousZoom");
+			ZoomOutToolStripMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ZoomOut");
 
-			cursorsMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Cursors");
-			cursorWidthMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("CursorWidth");
-			offsetMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Offset");
-			offsetValueMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("OffsetValue");
-			offsetBetweenXValuesMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("OffsetBetween2XValues");
+			CursorsMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Cursors");
+			CursorWidthMenu.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("CursorWidth");
+			OffsetMenuGroup.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Offset");
+			offsetValueToolStripMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("OffsetValue");
+			offsetBetween2XValuesToolStripMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("OffsetBetween2XValues");
 
-			optionsMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Options");
+			OptionsMenu.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Options");
 
-			backgroundColorMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("BackgroundColor");
-			blackBackgroundMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("BlackBackground");
-			whiteBackgroundMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("WhiteBackground");
-			axesGridMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("AxesGridManagement");
-			showXAxisGridMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ShowTheXAxisGrid");
-			showYAxesGridMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ShowTheYAxesGrid");
-			setAxisGridColourMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("SetAxisGridColour");
+			BackgroundColorMenu.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("BackgroundColor");
+			BlackBackgroundMenu.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("BlackBackground");
+			WhiteBackgroundMenu.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("WhiteBackground");
+			AxesGridManagementMenu.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("AxesGridManagement");
+			showXAxisGridLinesMenu.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ShowTheXAxisGrid");
+			showYAxesGridLinesMenu.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ShowTheYAxesGrid");
+			axesGridLinesColorMenu.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("SetAxisGridColour");
 
-			layoutCatalogMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("LayoutCatalogManagement");
-			layoutCatalogFileMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("LayoutCatalog_File");
-			layoutCatalogCommonMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("LayoutCatalog_Common");
+			LayoutListManagementMenu.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("LayoutCatalogManagement");
+			FileBasedLayoutListMenu.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("LayoutCatalog_File");
+			CommonLayoutListMenu.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("LayoutCatalog_Common");
 
-			segmentCountMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("SegmentCount");
+			SegmentCountToolStripMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("SegmentCount");
 
-			cursorsMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Cursors");
-			eventsMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Events");
-			eventLineWidthMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("EventLineWidth");
-			eventLinePatternMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("EventLinePattern");
-			eventLineColorMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("EventLineColor");
-			showEventOffsetMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ShowEventOffset");
-			showEventIndexMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ShowEventIndex");
+			CursorsMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Cursors");
+			eventToolStripMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Events");
+			eventLineWidth.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("EventLineWidth");
+			eventLinePattern.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("EventLinePattern");
+			eventLineColor.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("EventLineColor");
+			showEventOffset.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ShowEventOffset");
+			showEventIndex.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ShowEventIndex");
 
-			solidPatternMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("EventLinePattern_Solid");
-			dashPatternMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("EventLinePattern_Dash");
-			dashDotPatternMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("EventLinePattern_DashDot");
-			dotPatternMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("EventLinePattern_Dot");
-			smallDotPatternMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("EventLinePattern_SmallDot");
+			eventSolidLine.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("EventLinePattern_Solid");
+			eventDashLine.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("EventLinePattern_Dash");
+			eventDashDotLine.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("EventLinePattern_DashDot");
+			eventDotLine.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("EventLinePattern_Dot");
+			eventSmallDotLine.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("EventLinePattern_SmallDot");
 			
-			optionsMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Options");
+			OptionsMenu.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("Options");
 
-			chartToolTipMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ChartToolTip");
-			currentValuesBalloonMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("CurrentValuesOnBalloon");
-			autoSplitPositionMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("AutoSplitPosition");
-			currentValuesChartBackgroundMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("CurrentValuesOnChartBackground");
-			applySavedChannelPropertiesMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ApplySavedChannelProperties");
-			clearChannelHistoryMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ClearChannelPropertiesHistory");
-			userInteractionOnOpenMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("UserInteractionWhileOpeningFiles");
-			autoDeleteDuplicatesMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("AutomaticallyDeleteDuplicateChannels");
-			askDuplicateChannelsMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("AskTheUserWhetherToShowDuplicateChannels");
+			TTHelpMenu.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ChartToolTip");
+			ValuesOnBalloonMenu.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("CurrentValuesOnBalloon");
+			AutoSplitPositionMenu.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("AutoSplitPosition");
+			ValuesOnChartBackgroundMenu.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("CurrentValuesOnChartBackground");
+			ApplySavedChannelPropertiesMenu.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ApplySavedChannelProperties");
+			ClearHistoryMenu.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ClearChannelPropertiesHistory");
+			UserInteractionWhileOpeningFilesMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("UserInteractionWhileOpeningFiles");
+			AutomaticallyDeleteDuplicateChannelsMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("AutomaticallyDeleteDuplicateChannels");
+			AskTheUserWhetherToShowDuplicateChannelsMenuItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("AskTheUserWhetherToShowDuplicateChannels");
 
-			((GridColumn)SelectedChannelsGrid.PrimaryGrid.Columns["ChannelName"]).HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ChannelSelectionGrid_ChannelName");
-			((GridColumn)SelectedChannelsGrid.PrimaryGrid.Columns["ChannelDisplayName"]).HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ChannelSelectionGrid_ChannelDisplayName");
-			((GridColumn)SelectedChannelsGrid.PrimaryGrid.Columns["EnabledChannel"]).HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ChannelSelectionGrid_Enabled");
-			((GridColumn)SelectedChannelsGrid.PrimaryGrid.Columns["AutoScale"]).HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ChannelSelectionGrid_AutoScale");
+			((GridColumn)channelEnablingGrid.PrimaryGrid.Columns["ChannelName"]).HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ChannelSelectionGrid_ChannelName");
+			((GridColumn)channelEnablingGrid.PrimaryGrid.Columns["ChannelDisplayName"]).HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ChannelSelectionGrid_ChannelDisplayName");
+			((GridColumn)channelEnablingGrid.PrimaryGrid.Columns["EnabledChannel"]).HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ChannelSelectionGrid_Enabled");
+			((GridColumn)channelEnablingGrid.PrimaryGrid.Columns["AutoScale"]).HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("ChannelSelectionGrid_AutoScale");
 
-			((GridColumn)recordGrid.PrimaryGrid.Columns["Index"]).HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("History_Index");
-			((GridColumn)recordGrid.PrimaryGrid.Columns["DateAndTime"]).HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("History_DateAndTime");
+			((GridColumn)history.PrimaryGrid.Columns["Index"]).HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("History_Index");
+			((GridColumn)history.PrimaryGrid.Columns["DateAndTime"]).HeaderText = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("History_DateAndTime");
 
-			deviceItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("DEVICE");
-			basePeriodItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("BASEPERIOD");
-			dataBufferPercentageItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("DATABUFFERPERCENTAGE");
-			dataPercentageAfterTriggerItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("DATAPERCENTAGEAFTERTRIGGER");
-			triggerTypeItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("TRIGGERTYPE");
-			triggerReferenceValueItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("TRIGGERCHANNELREFERENCEVALUE");
-			startStopButton.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("STARTSTOP");
-			applyButton.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("SINGLERUN");
-			reloadDataItem.Tooltip = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("RELOADDATA");
-			clearButton.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("EXPORTALL");
-			exportAllMdfItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("EXPORTALLMDF");
-			exportAllCsvItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("EXPORTALLCSV");
-			filePrefixItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("FILEPREFIX");
+			DeviceLabel.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("DEVICE");
+			BasePeriodLabel.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("BASEPERIOD");
+			DataPercLabel.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("DATABUFFERPERCENTAGE");
+			DataPercentageAfterTriggerLabel.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("DATAPERCENTAGEAFTERTRIGGER");
+			TriggerTypeLabel.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("TRIGGERTYPE");
+			TriggerVariableValueLabel.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("TRIGGERCHANNELREFERENCEVALUE");
+			StartStopButton.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("STARTSTOP");
+			SingleRunButton.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("SINGLERUN");
+			ReloadDataButton.Tooltip = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("RELOADDATA");
+			ExportItem.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("EXPORTALL");
+			ExportMDF.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("EXPORTALLMDF");
+			ExportCSV.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("EXPORTALLCSV");
+			FilePrefixLabel.Text = LanguageAndUIStaticClass.TranslationBaseOnInterfaceTable("FILEPREFIX");
 		}
 		
 		/// <summary>
@@ -154,11 +154,11 @@ namespace EvteLio
 		{
 			if (chart == null) {
 				chartProgressBar = new ProgressBar();
-				chart = new EFIChart(Process.GetCurrentProcess().Id, EFIChart.ChartMode.CONTROL, this, ProjectLibrary.MyRemotableInterfaceAC, ProjectLibrary.EvmeLorACObj, chartProgressBar);
+				chart = new EFIChart(Process.GetCurrentProcess().Id, EFIChart.ChartMode.OSCILLOSCOPEMODE, this, ProjectLibrary.MyRemotableInterfaceAC, ProjectLibrary.EvmeLorACObj, chartProgressBar);
 				chart.Resize += new System.EventHandler(this.OnApplyLayoutClicked);
 				chart.ZoomEvent += new System.EventHandler(this.OnChartZoomChanged);
 				chart.SetMainFormMenu += new System.EventHandler(this.OnChartStatusRefresh);
-				chart.CurrentFileChanged += new System.EventHandler(this.eFIChart1_CurrentFileChanged);
+				chart.CurrentFileChanged += new System.EventHandler(this.OnChartStatusRefresh);
 				chart.Visible = true;
 				chart.Dock = DockStyle.Fill;
 				chart.SnapToNearestDataPoint(true);
@@ -177,14 +177,14 @@ namespace EvteLio
 			}
 			
 			// With an empty device name nothing is saved or reloaded past the layout save above.
-			if(saveItem.Text != "") {
-				MsgBoxResult bSel = ProjectLibrary.SelectDevice(this, saveItem.Text);
+			if(DeviceList.Text != "") {
+				MsgBoxResult bSel = ProjectLibrary.SelectDevice(this, DeviceList.Text);
 				if (bSel == MsgBoxResult.Yes) {
 					ProjectLibrary.deviceIsSet = true;
 					ReadDeviceSettings();
 					PopulateChannelGrid();
 					LoadChannelConfiguration();
-					Change_All_Menu();
+					UpdateChartStatusItems();
 				}
 				else if (bSel == MsgBoxResult.No){
 					ProjectLibrary.deviceIsSet = false;
@@ -201,7 +201,7 @@ namespace EvteLio
 		{
 			// The chart must exist before SetDataForCharting, which calls LoadPartData and the
 			// layout methods on it.
-			AddChart(chartPanel, 0, 1);
+			AddChart(chartTableLayout, 0, 1);
 			// The loaded flag always mirrors the result, so the toolbar state is refreshed on both
 			// paths.
 			if (SetDataForCharting()) {
@@ -223,17 +223,17 @@ namespace EvteLio
 			// "#" or an empty string means no value was read. Otherwise the raw value is divided
 			// by 1000, so "2500" is shown as 2.5.
 			if ((val == "#") || (val == "")) {
-				timeBaseValueItem.Text = "#";
+				BasePeriod.Text = "#";
 			}
 			else {
-				timeBaseValueItem.Text = StringModule.NUM_to_STRINGA_decimali_significativi(Convert.ToDouble(val) / 1000, 2, ".");
+				BasePeriod.Text = StringModule.NUM_to_STRINGA_decimali_significativi(Convert.ToDouble(val) / 1000, 2, ".");
 			}
 			
-			timeBaseUnitItem.SelectedIndex = 0;
+			BasePeriodMultiplier.SelectedIndex = 0;
 			// The time base unit is reset to the first entry each time the device settings are
 			// read.
-			timeBaseUnitItem.Text = "1";
-			timeBaseUnitItem.Enabled = true;
+			BasePeriodMultiplier.Text = "1";
+			BasePeriodMultiplier.Enabled = true;
 			
 			val = "";
 			ProjectLibrary.ectserver.ReadChannelValue(ProjectLibrary.MyOscilloscope.DeviceFullName, ProjectLibrary.MyOscilloscope.XA_DataBufferPercentageAddress.name, ref val);
@@ -243,8 +243,8 @@ namespace EvteLio
 				val = "100";
 			}
 			
-			SelectClosestItem(modeItem, Convert.ToInt32(val));
-			modeItem.Enabled = true;
+			SelectClosestItem(DataPercentage, Convert.ToInt32(val));
+			DataPercentage.Enabled = true;
 			
 			ProjectLibrary.ectserver.ReadChannelValue(ProjectLibrary.MyOscilloscope.DeviceFullName, ProjectLibrary.MyOscilloscope.XA_AfterTriggerEventDataBufferPercentageAddress.name, ref val);
 			// Here "#" or empty falls back to 0 percent after the trigger, unlike the buffer
@@ -253,14 +253,14 @@ namespace EvteLio
 				val = "0";
 			}
 			
-			SelectClosestItem(itemLabelPostTrigger, Convert.ToInt32(val));
-			itemLabelPostTrigger.Enabled = true;
+			SelectClosestItem(DataPercentageAfterTrigger, Convert.ToInt32(val));
+			DataPercentageAfterTrigger.Enabled = true;
 
 			// Coupling is reset to the first entry and the threshold to 0 on every read; neither
 			// is read from the device.
-			couplingItem.SelectedIndex = 0;
-			couplingItem.Text = Convert.ToString(couplingItem.Items[0]);
-			thresholdItem.Text = "0";
+			TriggerType.SelectedIndex = 0;
+			TriggerType.Text = Convert.ToString(TriggerType.Items[0]);
+			TriggerChannelValue.Text = "0";
 		}
 		
 		/// <summary>
@@ -290,11 +290,11 @@ namespace EvteLio
 		{
 			//Tabella dei canali selezionabili
 			//Init table of selectabile channels
-			((CustomCollection<GridElement>)((GridContainer)SelectedChannelsGrid.PrimaryGrid).Rows).Clear();
+			((CustomCollection<GridElement>)((GridContainer)channelEnablingGrid.PrimaryGrid).Rows).Clear();
 
 			// The trigger probe list is rebuilt together with the grid, so both always hold the
 			// same channels.
-			probeItem.Items.Clear();
+			TriggerChannelNameList.Items.Clear();
 			
 			float maxChannelNameItemWidth = 200;
 			
@@ -322,12 +322,12 @@ namespace EvteLio
 				if (dR.Length == 1 && ProjectLibrary.MyOscilloscope.currentEctDeviceScalingTable.Select("ID = '" + Convert.ToString(dR[0]["Channel_ScalingID"]) + "'").Length == 1) {				
 					//Aggiungi voce alla tabella
 					//Add entry to table
-					GridRow oRow = SelectedChannelsGrid.PrimaryGrid.NewRow();
+					GridRow oRow = channelEnablingGrid.PrimaryGrid.NewRow();
 					oRow["ChannelName"].Value = oSC.name;
 					oRow["ChannelDisplayName"].Value = oSC.displayName;
 					oRow["EnabledChannel"].Value = false;
 					oRow["AutoScale"].Value = false;
-					((CustomCollection<GridElement>)((GridContainer)SelectedChannelsGrid.PrimaryGrid).Rows).Add(oRow);
+					((CustomCollection<GridElement>)((GridContainer)channelEnablingGrid.PrimaryGrid).Rows).Add(oRow);
 					
 					//Aggiungi voce alla lista della combo box del trigger
 					//Add entry to list of trigger combo box
@@ -341,19 +341,19 @@ namespace EvteLio
 						}
 					}
 					
-					probeItem.Items.Add(oSC.name);
+					TriggerChannelNameList.Items.Add(oSC.name);
 				}
 			}
 			
 			// The combo and its drop-down share the same width, so names are not cut off in
 			// either.
-			probeItem.ComboWidth = (int) maxChannelNameItemWidth;
-			probeItem.DropDownWidth = (int) maxChannelNameItemWidth;
+			TriggerChannelNameList.ComboWidth = (int) maxChannelNameItemWidth;
+			TriggerChannelNameList.DropDownWidth = (int) maxChannelNameItemWidth;
 			
 			// With no valid channels, the trigger probe is left with no selection.
-			if (probeItem.Items.Count > 0) {
-				probeItem.SelectedIndex = 0;
-				probeItem.Text = Convert.ToString(probeItem.Items[0]);
+			if (TriggerChannelNameList.Items.Count > 0) {
+				TriggerChannelNameList.SelectedIndex = 0;
+				TriggerChannelNameList.Text = Convert.ToString(TriggerChannelNameList.Items[0]);
 			}
 		}
 		
@@ -376,8 +376,8 @@ namespace EvteLio
 			
 			//Loop sulle righe (segnali)
 			//loop on signals
-			for (int i = 0; i < ((CustomCollection<GridElement>)((GridContainer)SelectedChannelsGrid.PrimaryGrid).Rows).Count; i++) {
-				GridRow oGridRow = (GridRow)((CustomCollection<GridElement>)((GridContainer)SelectedChannelsGrid.PrimaryGrid).Rows)[i];
+			for (int i = 0; i < ((CustomCollection<GridElement>)((GridContainer)channelEnablingGrid.PrimaryGrid).Rows).Count; i++) {
+				GridRow oGridRow = (GridRow)((CustomCollection<GridElement>)((GridContainer)channelEnablingGrid.PrimaryGrid).Rows)[i];
 				
 				//Lettura della configurazione di auto-nodo
 				//Read auto-node configuration
@@ -472,12 +472,12 @@ namespace EvteLio
 						} //if (dSC.Length == 1)
 					} //if (dR.Length == 1)
 				} //if (enableCurrentChannel && ProjectLibrary.MyOscilloscope.currentEctDeviceAllChannelTable != null)
-			} //for (int i = 0; i < ((CustomCollection<GridElement>)((GridContainer)SelectedChannelsGrid.PrimaryGrid).Rows).Count; i++)
+			} //for (int i = 0; i < ((CustomCollection<GridElement>)((GridContainer)channelEnablingGrid.PrimaryGrid).Rows).Count; i++)
 
 			// The session is built from the table just filled. Only its first part, parti[0], is
 			// loaded into the chart.
 			if (CreateChartSession(this, ProjectLibrary.ActiveConfigurationChannelTable)) {
-				if (chart.LoadPartData(this, ProjectLibrary.MyOscilloscope.chartSession, 0, ProjectLibrary.MyOscilloscope.chartSession.parti[0], 0, ElneTix.CommonEnums.SIDE.NO_SIDE, false)) {
+				if (chart.LoadPartData(this, ProjectLibrary.MyOscilloscope.chartSession, 0, ProjectLibrary.MyOscilloscope.chartSession.parti[0], 0, ElneTix.CommonEnums.SIDE.NONE, false)) {
 					//Verifica del layout della chart
 					//Verify chart layout
 					if(chart.GetSideCount() < 1) {

@@ -176,6 +176,7 @@ namespace EvteLio
          this.pz = new System.Windows.Forms.ToolStripButton();
          this.downloadingBackgroundWorker = new System.ComponentModel.BackgroundWorker();
          this.reloadOperationTimer = new System.Windows.Forms.Timer(this.components);
+         this.startupTimer = new System.Windows.Forms.Timer(this.components);
          this.comboItem28 = new DevComponents.Editors.ComboItem();
          this.comboItem29 = new DevComponents.Editors.ComboItem();
          this.comboItem30 = new DevComponents.Editors.ComboItem();
@@ -306,8 +307,8 @@ namespace EvteLio
             this.comboItem14});
          this.DeviceList.Name = "DeviceList";
          this.DeviceList.Text = "Debug";
-         this.DeviceList.SelectedIndexChanged += new System.EventHandler(this.DeviceList_SelectedIndexChanged);
-         this.DeviceList.Click += new System.EventHandler(this.DeviceList_Click);
+         this.DeviceList.SelectedIndexChanged += new System.EventHandler(this.OnSaveItemClick);
+         this.DeviceList.Click += new System.EventHandler(this.OnEmptyHandler);
          //
          // Debug
          //
@@ -322,7 +323,7 @@ namespace EvteLio
          this.RefreshButton.Image = global::EvteLio.Properties.Resources.RedoDark;
          this.RefreshButton.Name = "RefreshButton";
          this.RefreshButton.Visible = false;
-         this.RefreshButton.Click += new System.EventHandler(this.RefreshButton_Click);
+         this.RefreshButton.Click += new System.EventHandler(this.OnRunRequested);
          //
          // separator1
          //
@@ -435,7 +436,7 @@ namespace EvteLio
          this.AboutButton.Image = global::EvteLio.Properties.Resources.info;
          this.AboutButton.ItemAlignment = DevComponents.DotNetBar.eItemAlignment.Far;
          this.AboutButton.Name = "AboutButton";
-         this.AboutButton.Click += new System.EventHandler(this.AboutButton_Click);
+         this.AboutButton.Click += new System.EventHandler(this.OnAboutClick);
          //
          // channelEnablingGrid
          // 
@@ -560,7 +561,7 @@ namespace EvteLio
          this.TriggerChannelNameList.ItemHeight = 18;
          this.TriggerChannelNameList.Name = "TriggerChannelNameList";
          this.TriggerChannelNameList.Text = "Debug";
-         this.TriggerChannelNameList.Click += new System.EventHandler(this.TriggerChannelNameList_Click);
+         this.TriggerChannelNameList.Click += new System.EventHandler(this.OnPlaceholderClicked);
          //
          // TriggerVariableValueLabel
          //
@@ -580,14 +581,14 @@ namespace EvteLio
          this.ReloadDataButton.ItemAlignment = DevComponents.DotNetBar.eItemAlignment.Center;
          this.ReloadDataButton.Name = "ReloadDataButton";
          this.ReloadDataButton.Tag = "RELOADDATA";
-         this.ReloadDataButton.Click += new System.EventHandler(this.ReloadDataButton_Click);
+         this.ReloadDataButton.Click += new System.EventHandler(this.ShowOscillogram_Click);
          //
          // SingleRunButton
          //
          this.SingleRunButton.Name = "SingleRunButton";
          this.SingleRunButton.Tag = "SINGLERUN";
          this.SingleRunButton.Text = "sr";
-         this.SingleRunButton.Click += new System.EventHandler(this.SingleRunButton_Click);
+         this.SingleRunButton.Click += new System.EventHandler(this.OnRunClick);
          //
          // StartStopButton
          //
@@ -597,7 +598,7 @@ namespace EvteLio
          this.StartStopButton.Name = "StartStopButton";
          this.StartStopButton.Symbol = "\uF04B";
          this.StartStopButton.Tag = "STARTSTOP";
-         this.StartStopButton.Click += new System.EventHandler(this.StartStopButton_Click);
+         this.StartStopButton.Click += new System.EventHandler(this.OnStartAcquisitionClicked);
          //
          // labelCounter
          //
@@ -709,14 +710,14 @@ namespace EvteLio
          this.ExportMDF.Name = "ExportMDF";
          this.ExportMDF.Tag = "EXPORTALLMDF";
          this.ExportMDF.Text = "mdf";
-         this.ExportMDF.Click += new System.EventHandler(this.ExportMDF_Click);
+         this.ExportMDF.Click += new System.EventHandler(this.SaveToMDFFile_Click);
          //
          // ExportCSV
          //
          this.ExportCSV.Name = "ExportCSV";
          this.ExportCSV.Tag = "EXPORTALLCSV";
          this.ExportCSV.Text = "csv";
-         this.ExportCSV.Click += new System.EventHandler(this.ExportCSV_Click);
+         this.ExportCSV.Click += new System.EventHandler(this.SaveToCSVFile_Click);
          //
          // separatorP
          //
@@ -734,7 +735,7 @@ namespace EvteLio
          this.PrefixBox.Name = "PrefixBox";
          this.PrefixBox.Stretch = true;
          this.PrefixBox.WatermarkColor = System.Drawing.SystemColors.GrayText;
-         this.PrefixBox.TextChanged += new System.EventHandler(this.PrefixBox_TextChanged);
+         this.PrefixBox.TextChanged += new System.EventHandler(this.FileNamePrefix_TextChanged);
          // 
          // history
          // 
@@ -752,9 +753,9 @@ namespace EvteLio
          this.history.PrimaryGrid.ShowRowHeaders = false;
          this.history.Size = new System.Drawing.Size(220, 145);
          this.history.TabIndex = 1;
-         this.history.CellDoubleClick += new System.EventHandler<DevComponents.DotNetBar.SuperGrid.GridCellDoubleClickEventArgs>(this.history_CellDoubleClick);
-         this.history.SelectionChanged += new System.EventHandler<DevComponents.DotNetBar.SuperGrid.GridEventArgs>(this.history_SelectionChanged);
-         this.history.KeyDown += new System.Windows.Forms.KeyEventHandler(this.history_KeyDown);
+         this.history.CellDoubleClick += new System.EventHandler<DevComponents.DotNetBar.SuperGrid.GridCellDoubleClickEventArgs>(this.OnRecordDoubleClick);
+         this.history.SelectionChanged += new System.EventHandler<DevComponents.DotNetBar.SuperGrid.GridEventArgs>(this.OnRecordSelected);
+         this.history.KeyDown += new System.Windows.Forms.KeyEventHandler(this.OnRecordKeyDown);
          // 
          // Index
          // 
@@ -831,7 +832,7 @@ namespace EvteLio
          this.chartTableLayout.RowStyles.Add(new System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Percent, 100F));
          this.chartTableLayout.Size = new System.Drawing.Size(831, 484);
          this.chartTableLayout.TabIndex = 0;
-         this.chartTableLayout.Paint += new System.Windows.Forms.PaintEventHandler(this.chartTableLayout_Paint);
+         this.chartTableLayout.Paint += new System.Windows.Forms.PaintEventHandler(this.FrmMDI_Paint);
          // 
          // mainToolStrip
          // 
@@ -966,7 +967,7 @@ namespace EvteLio
          this.PrintToolStripMenuItem.Name = "PrintToolStripMenuItem";
          this.PrintToolStripMenuItem.Size = new System.Drawing.Size(308, 22);
          this.PrintToolStripMenuItem.Text = "Print";
-         this.PrintToolStripMenuItem.Click += new System.EventHandler(this.PrintToolStripMenuItem_Click);
+         this.PrintToolStripMenuItem.Click += new System.EventHandler(this.OnPrintClicked);
          // 
          // ExportToolStripMenuItem
          // 
@@ -994,14 +995,14 @@ namespace EvteLio
          this.ExportImage.Name = "ExportImage";
          this.ExportImage.Size = new System.Drawing.Size(408, 22);
          this.ExportImage.Text = "Image";
-         this.ExportImage.Click += new System.EventHandler(this.ExportImage_Click);
+         this.ExportImage.Click += new System.EventHandler(this.OnExportImageClick);
          // 
          // ExportToCsvFileToolStripMenuItem
          // 
          this.ExportToCsvFileToolStripMenuItem.Name = "ExportToCsvFileToolStripMenuItem";
          this.ExportToCsvFileToolStripMenuItem.Size = new System.Drawing.Size(408, 22);
          this.ExportToCsvFileToolStripMenuItem.Text = "ExportToCsvFileToolStripMenuItem";
-         this.ExportToCsvFileToolStripMenuItem.Click += new System.EventHandler(this.ExportToCsvFileToolStripMenuItem_Click);
+         this.ExportToCsvFileToolStripMenuItem.Click += new System.EventHandler(this.OnExportCsvClick);
          // 
          // ExportToEBLfileToolStripMenuItem
          // 
@@ -1015,7 +1016,7 @@ namespace EvteLio
          this.ExportToMDFFileToolStripMenuItem.Name = "ExportToMDFFileToolStripMenuItem";
          this.ExportToMDFFileToolStripMenuItem.Size = new System.Drawing.Size(408, 22);
          this.ExportToMDFFileToolStripMenuItem.Text = "ExportToMDFFileToolStripMenuItem";
-         this.ExportToMDFFileToolStripMenuItem.Click += new System.EventHandler(this.ExportToMDFFileToolStripMenuItem_Click);
+         this.ExportToMDFFileToolStripMenuItem.Click += new System.EventHandler(this.OnExportMdfClick);
          // 
          // ExportTo2DFormatToolStripMenuItem
          // 
@@ -1056,14 +1057,14 @@ namespace EvteLio
          this.cursor1ToolStripMenuItem.Name = "cursor1ToolStripMenuItem";
          this.cursor1ToolStripMenuItem.Size = new System.Drawing.Size(140, 22);
          this.cursor1ToolStripMenuItem.Text = "1";
-         this.cursor1ToolStripMenuItem.Click += new System.EventHandler(this.cursor1ToolStripMenuItem_Click);
+         this.cursor1ToolStripMenuItem.Click += new System.EventHandler(this.OnSingleCursorClicked);
          // 
          // cursor2ToolStripMenuItem
          // 
          this.cursor2ToolStripMenuItem.Name = "cursor2ToolStripMenuItem";
          this.cursor2ToolStripMenuItem.Size = new System.Drawing.Size(140, 22);
          this.cursor2ToolStripMenuItem.Text = "2";
-         this.cursor2ToolStripMenuItem.Click += new System.EventHandler(this.cursor2ToolStripMenuItem_Click);
+         this.cursor2ToolStripMenuItem.Click += new System.EventHandler(this.OnDualCursorClicked);
          // 
          // CursorWidthMenu
          // 
@@ -1080,21 +1081,21 @@ namespace EvteLio
          this.CursorWidth1.Name = "CursorWidth1";
          this.CursorWidth1.Size = new System.Drawing.Size(80, 22);
          this.CursorWidth1.Text = "1";
-         this.CursorWidth1.Click += new System.EventHandler(this.CursorWidth1_Click);
+         this.CursorWidth1.Click += new System.EventHandler(this.OnCursorWidth1Clicked);
          // 
          // CursorWidth3
          // 
          this.CursorWidth3.Name = "CursorWidth3";
          this.CursorWidth3.Size = new System.Drawing.Size(80, 22);
          this.CursorWidth3.Text = "3";
-         this.CursorWidth3.Click += new System.EventHandler(this.CursorWidth3_Click);
+         this.CursorWidth3.Click += new System.EventHandler(this.OnCursorWidth3Clicked);
          // 
          // CursorWidth5
          // 
          this.CursorWidth5.Name = "CursorWidth5";
          this.CursorWidth5.Size = new System.Drawing.Size(80, 22);
          this.CursorWidth5.Text = "5";
-         this.CursorWidth5.Click += new System.EventHandler(this.CursorWidth5_Click);
+         this.CursorWidth5.Click += new System.EventHandler(this.OnCursorWidth5Clicked);
          // 
          // toolStripSeparator18
          // 
@@ -1144,7 +1145,7 @@ namespace EvteLio
          this.TTHelpMenu.Name = "TTHelpMenu";
          this.TTHelpMenu.Size = new System.Drawing.Size(259, 22);
          this.TTHelpMenu.Text = "TThelp";
-         this.TTHelpMenu.Click += new System.EventHandler(this.TTHelpMenu_Click);
+         this.TTHelpMenu.Click += new System.EventHandler(this.OnChartToolTipToggled);
          // 
          // toolStripSeparator6
          // 
@@ -1157,7 +1158,7 @@ namespace EvteLio
          this.ValuesOnChartBackgroundMenu.Name = "ValuesOnChartBackgroundMenu";
          this.ValuesOnChartBackgroundMenu.Size = new System.Drawing.Size(259, 22);
          this.ValuesOnChartBackgroundMenu.Text = "ValuesOnChartBackground";
-         this.ValuesOnChartBackgroundMenu.Click += new System.EventHandler(this.ValuesOnChartBackgroundMenu_Click);
+         this.ValuesOnChartBackgroundMenu.Click += new System.EventHandler(this.OnCurrentValuesOnChartToggled);
          // 
          // ValuesOnBalloonMenu
          // 
@@ -1165,7 +1166,7 @@ namespace EvteLio
          this.ValuesOnBalloonMenu.Name = "ValuesOnBalloonMenu";
          this.ValuesOnBalloonMenu.Size = new System.Drawing.Size(259, 22);
          this.ValuesOnBalloonMenu.Text = "ValuesOnBalloon";
-         this.ValuesOnBalloonMenu.Click += new System.EventHandler(this.ValuesOnBalloonMenu_Click);
+         this.ValuesOnBalloonMenu.Click += new System.EventHandler(this.OnCurrentValuesOnBalloonToggled);
          // 
          // toolStripSeparator8
          // 
@@ -1178,7 +1179,7 @@ namespace EvteLio
          this.AutoSplitPositionMenu.Name = "AutoSplitPositionMenu";
          this.AutoSplitPositionMenu.Size = new System.Drawing.Size(259, 22);
          this.AutoSplitPositionMenu.Text = "AutoSplitPosition";
-         this.AutoSplitPositionMenu.Click += new System.EventHandler(this.AutoSplitPositionMenu_Click);
+         this.AutoSplitPositionMenu.Click += new System.EventHandler(this.OnAutoSplitToggled);
          // 
          // toolStripSeparator9
          // 
@@ -1191,14 +1192,14 @@ namespace EvteLio
          this.ApplySavedChannelPropertiesMenu.Name = "ApplySavedChannelPropertiesMenu";
          this.ApplySavedChannelPropertiesMenu.Size = new System.Drawing.Size(259, 22);
          this.ApplySavedChannelPropertiesMenu.Text = "ApplySavedProperties";
-         this.ApplySavedChannelPropertiesMenu.Click += new System.EventHandler(this.ApplySavedChannelPropertiesMenu_Click);
+         this.ApplySavedChannelPropertiesMenu.Click += new System.EventHandler(this.OnApplySavedChannelPropertiesToggled);
          // 
          // ClearHistoryMenu
          // 
          this.ClearHistoryMenu.Name = "ClearHistoryMenu";
          this.ClearHistoryMenu.Size = new System.Drawing.Size(259, 22);
          this.ClearHistoryMenu.Text = "ClearHistory";
-         this.ClearHistoryMenu.Click += new System.EventHandler(this.ClearHistoryMenu_Click);
+         this.ClearHistoryMenu.Click += new System.EventHandler(this.OnClearHistoryClicked);
          // 
          // toolStripSeparator10
          // 
@@ -1223,14 +1224,14 @@ namespace EvteLio
          this.FileBasedLayoutListMenu.Name = "FileBasedLayoutListMenu";
          this.FileBasedLayoutListMenu.Size = new System.Drawing.Size(186, 22);
          this.FileBasedLayoutListMenu.Text = "File Based Layout List";
-         this.FileBasedLayoutListMenu.Click += new System.EventHandler(this.FileBasedLayoutListMenu_Click);
+         this.FileBasedLayoutListMenu.Click += new System.EventHandler(this.OnPlaceholderClicked);
          // 
          // CommonLayoutListMenu
          // 
          this.CommonLayoutListMenu.Name = "CommonLayoutListMenu";
          this.CommonLayoutListMenu.Size = new System.Drawing.Size(186, 22);
          this.CommonLayoutListMenu.Text = "Common Layout List";
-         this.CommonLayoutListMenu.Click += new System.EventHandler(this.CommonLayoutListMenu_Click);
+         this.CommonLayoutListMenu.Click += new System.EventHandler(this.OnCommonLayoutClicked);
          // 
          // toolStripSeparator14
          // 
@@ -1280,14 +1281,14 @@ namespace EvteLio
          this.BlackBackgroundMenu.Name = "BlackBackgroundMenu";
          this.BlackBackgroundMenu.Size = new System.Drawing.Size(172, 22);
          this.BlackBackgroundMenu.Text = "Black background";
-         this.BlackBackgroundMenu.Click += new System.EventHandler(this.BlackBackgroundMenu_Click);
+         this.BlackBackgroundMenu.Click += new System.EventHandler(this.OnDarkBackgroundClicked);
          // 
          // WhiteBackgroundMenu
          // 
          this.WhiteBackgroundMenu.Name = "WhiteBackgroundMenu";
          this.WhiteBackgroundMenu.Size = new System.Drawing.Size(172, 22);
          this.WhiteBackgroundMenu.Text = "White background";
-         this.WhiteBackgroundMenu.Click += new System.EventHandler(this.WhiteBackgroundMenu_Click);
+         this.WhiteBackgroundMenu.Click += new System.EventHandler(this.OnWhiteBackgroundClicked);
          // 
          // toolStripSeparator16
          // 
@@ -1312,7 +1313,7 @@ namespace EvteLio
          this.showXAxisGridLinesMenu.Name = "showXAxisGridLinesMenu";
          this.showXAxisGridLinesMenu.Size = new System.Drawing.Size(183, 22);
          this.showXAxisGridLinesMenu.Text = "ShowXAxisGridLines";
-         this.showXAxisGridLinesMenu.Click += new System.EventHandler(this.showXAxisGridLinesMenu_Click);
+         this.showXAxisGridLinesMenu.Click += new System.EventHandler(this.OnShowXAxisGridLinesToggled);
          // 
          // showYAxesGridLinesMenu
          // 
@@ -1322,14 +1323,14 @@ namespace EvteLio
          this.showYAxesGridLinesMenu.Name = "showYAxesGridLinesMenu";
          this.showYAxesGridLinesMenu.Size = new System.Drawing.Size(183, 22);
          this.showYAxesGridLinesMenu.Text = "ShowYAxesGridLines";
-         this.showYAxesGridLinesMenu.Click += new System.EventHandler(this.showYAxesGridLinesMenu_Click);
+         this.showYAxesGridLinesMenu.Click += new System.EventHandler(this.OnShowYAxesGridLinesToggled);
          // 
          // axesGridLinesColorMenu
          // 
          this.axesGridLinesColorMenu.Name = "axesGridLinesColorMenu";
          this.axesGridLinesColorMenu.Size = new System.Drawing.Size(183, 22);
          this.axesGridLinesColorMenu.Text = "AxesGridLinesColor";
-         this.axesGridLinesColorMenu.Click += new System.EventHandler(this.axesGridLinesColorMenu_Click);
+         this.axesGridLinesColorMenu.Click += new System.EventHandler(this.OnAxisGridLineColorClicked);
          // 
          // toolStripSeparator12
          // 
@@ -1520,7 +1521,7 @@ namespace EvteLio
          this.ZoomOutToolStripMenuItem.Name = "ZoomOutToolStripMenuItem";
          this.ZoomOutToolStripMenuItem.Size = new System.Drawing.Size(23, 22);
          this.ZoomOutToolStripMenuItem.Text = "zo";
-         this.ZoomOutToolStripMenuItem.Click += new System.EventHandler(this.ZoomOutToolStripMenuItem_Click);
+         this.ZoomOutToolStripMenuItem.Click += new System.EventHandler(this.OnResetViewClicked);
          // 
          // pz
          // 
@@ -1531,18 +1532,22 @@ namespace EvteLio
          this.pz.Name = "pz";
          this.pz.Size = new System.Drawing.Size(23, 22);
          this.pz.Text = "pz";
-         this.pz.Click += new System.EventHandler(this.pz_Click);
+         this.pz.Click += new System.EventHandler(this.OnUndoZoomClicked);
          // 
          // downloadingBackgroundWorker
          // 
          this.downloadingBackgroundWorker.WorkerSupportsCancellation = true;
-         this.downloadingBackgroundWorker.DoWork += new System.ComponentModel.DoWorkEventHandler(this.downloadingBackgroundWorker_DoWork);
-         this.downloadingBackgroundWorker.RunWorkerCompleted += new System.ComponentModel.RunWorkerCompletedEventHandler(this.downloadingBackgroundWorker_RunWorkerCompleted);
+         this.downloadingBackgroundWorker.DoWork += new System.ComponentModel.DoWorkEventHandler(this.OnAcquisitionDoWork);
+         this.downloadingBackgroundWorker.RunWorkerCompleted += new System.ComponentModel.RunWorkerCompletedEventHandler(this.OnAcquisitionCompleted);
          // 
          // reloadOperationTimer
          // 
          this.reloadOperationTimer.Interval = 1;
-         this.reloadOperationTimer.Tick += new System.EventHandler(this.reloadOperationTimer_Tick);
+         this.reloadOperationTimer.Tick += new System.EventHandler(this.OnStartStopClick);
+         // 
+         // startupTimer
+         // 
+         this.startupTimer.Tick += new System.EventHandler(this.TimerExternalControl_Tick);
          //
          // No trigger
          //
@@ -1566,7 +1571,7 @@ namespace EvteLio
          // 
          // updatingChartBackgroundWorker
          //
-         this.updatingChartBackgroundWorker.DoWork += new System.ComponentModel.DoWorkEventHandler(this.updatingChartBackgroundWorker_DoWork);
+         this.updatingChartBackgroundWorker.DoWork += new System.ComponentModel.DoWorkEventHandler(this.OnRecordLoadDoWork);
          // 
          // frmMDI
          // 
@@ -1586,9 +1591,9 @@ namespace EvteLio
          this.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen;
          this.Text = "ECT Oscilloscope";
          this.WindowState = System.Windows.Forms.FormWindowState.Maximized;
-         this.FormClosing += new System.Windows.Forms.FormClosingEventHandler(this.frmMDI_FormClosing);
-         this.Load += new System.EventHandler(this.frmMDI_Load);
-         this.KeyDown += new System.Windows.Forms.KeyEventHandler(this.frmMDI_KeyDown);
+         this.FormClosing += new System.Windows.Forms.FormClosingEventHandler(this.FrmMDI_FormClosing);
+         this.Load += new System.EventHandler(this.FrmMDI_Load);
+         this.KeyDown += new System.Windows.Forms.KeyEventHandler(this.OnChartKeyDown);
          ((System.ComponentModel.ISupportInitialize)(this.mainSettingsBar)).EndInit();
          ((System.ComponentModel.ISupportInitialize)(this.activationBar)).EndInit();
          this.gridPanel.ResumeLayout(false);

@@ -228,6 +228,7 @@ namespace DevComponents.DotNetBar
         public event EventHandler TextChanged;
         public event KeyEventHandler KeyDown;
         public void Focus() { Box.Focus(); }
+        public int SelectionStart { get { return Box.TextBox.SelectionStart; } set { Box.TextBox.SelectionStart = value; } }
     }
 
     public class ComboBoxItem : BaseItem
