@@ -461,7 +461,7 @@ namespace EvteLio
 			var deviceFromSettings = SettingsStaticClass.ApplicationLevelSettingsObj.GetSetting("OscilloscopeConfiguration", "DeviceBaseName", text).settingValue;
             var ecttoolApp = ProjectLibrary.MyRemotableInterface;
 			var excludeAlertConditions = ProjectLibrary.MyAlterParameter;
-			ProjectLibrary.EvmeLorObj.LoadDeviceList(this, ecttoolApp, excludeAlertConditions, "ECT Oscilloscope", false, false, false);
+			ProjectLibrary.EvmeLorObj.LoadDeviceList(this, ecttoolApp, excludeAlertConditions, "ECT Oscilloscope", false, false, true);
 			var dataTable = ProjectLibrary.EvmeLorObj.ExpandWithMultiDevice(ProjectLibrary.EvmeLorObj.DevicesDataSet.Tables["Devices"]);
 			for (int i = 0; i < dataTable.Rows.Count; i++)
 			{

@@ -1,0 +1,171 @@
+using System;
+using System.Collections.Generic;
+using System.Data;
+using System.IO;
+using System.Windows.Forms;
+using CalneZa;
+using EvteLio;
+using Microsoft.VisualBasic;
+using Xunit;
+
+/// <summary>
+/// The oscilloscope ECTOscilloscope.exe (033) as its main window drives it: ProjectLibrary picks the
+/// device, OscilloscopeClass sends the acquisition set-up to the ECU stand-in through ECTServer (010).
+/// The device is an ELF device of the data folder whose oscilloscope variables (TabOscilloscope) sit at
+/// fixed addresses of the ECU's memory. One test a job, then the error paths.
+/// </summary>
+public class OscilloscopeTests : IDisposable
+{
+    readonly string data = Path.Combine(Path.GetTempPath(), "ect-osc-" + Guid.NewGuid().ToString("N"));
+    readonly object oldPath = RegistryUtilityModule.GetJalriRiaSettingRegistryValue("Path");
+    readonly string oldDir = Environment.CurrentDirectory;
+    readonly Form owner = new Form();
+
+    public OscilloscopeTests()
+    {
+        // The libraries upper-case whole data paths, so the data folder is given as ".".
+        Directory.CreateDirectory(data);
+        Environment.CurrentDirectory = data;
+        RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", ".");
+        // The ECU: its static table starts at 0x3000 (the word at 0), its firmware's name at 0x3200.
+        var ecu = new TalvaLor.SyneBex("127.0.0.1", false);
+        Assert.True(ecu.SCO_InitComunicazione("OscilloscopeTests"));
+        ecu.SCO_WriteCAN_ArrayBytes_Versioni(TalvaLor.SyneBex.VirtualDeviceName_InterfacciaParallela, 0UL, new byte[] { 0, 0, 0x30, 0 }, 0, 4);
+        ecu.SCO_WriteCAN_ArrayBytes_Versioni(TalvaLor.SyneBex.VirtualDeviceName_InterfacciaParallela, 0x3200UL, System.Text.Encoding.ASCII.GetBytes("OSCFW1.0"), 0, 8);
+        ecu.SCO_ChiudiServerComunicazione();
+        WriteDevice("OSC", true);
+        WriteDevice("PLAIN", false);
+        ProjectLibrary.InitECTLibraries(typeof(MainForm).Assembly);
+        ProjectLibrary.OscilloscopeErrorList = new List<ProjectLibrary.OscilloscopeError>();
+        // As the main window lists the devices, asking which have an oscilloscope.
+        ProjectLibrary.EvmeLorObj.LoadDeviceList(owner, ProjectLibrary.MyRemotableInterface, ProjectLibrary.MyAlterParameter, "ECT Oscilloscope", false, false, true);
+    }
+
+    public void Dispose()
+    {
+        if (ProjectLibrary.ectserver != null) ProjectLibrary.ChiudiComunicazione();
+        owner.Dispose();
+        RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", oldPath ?? "");
+        Environment.CurrentDirectory = oldDir;
+        Directory.Delete(data, true);
+        var channel = System.Runtime.Remoting.Channels.ChannelServices.GetChannel("EFIECTXMLClient");
+        if (channel != null) System.Runtime.Remoting.Channels.ChannelServices.UnregisterChannel(channel);
+    }
+
+    static DataTable Table(DataSet ds, string name, params string[] columns)
+    {
+        var t = ds.Tables.Add(name);
+        foreach (var c in columns) t.Columns.Add(c);
+        return t;
+    }
+
+    /// <summary>
+    /// Channels SPEED and LOAD (2 bytes, gain 0.5) may be acquired; the XA_ variables are the
+    /// oscilloscope's controls in the ECU (4 bytes each from 0x3100). Without TabOscilloscope the
+    /// device has no oscilloscope.
+    /// </summary>
+    void WriteDevice(string name, bool oscilloscope)
+    {
+        var ds = new DataSet(name);
+        Table(ds, "CAN_Id", "ToEcu_App_CAN_Id", "App_CAN_Id", "ToEcu_Kernel_CAN_Id", "Kernel_CAN_Id").Rows.Add("0x600", "0x580", "0x7E0", "0x7E8");
+        Table(ds, "CommunicationLineSettings", "Line", "BitRate").Rows.Add("CAN", "500");
+        Table(ds, "Microchip", "MC_LSBMSB", "MC_ForceTSAddressToMSBLSB").Rows.Add("true", "false");
+        Table(ds, "TabCan", "CanAdr", "Descrizione").Rows.Add("192", name);
+        Table(ds, "ELFData", "ELFName", "ELFIDStringName", "ELFIDStringSize", "ELFIDStringValue", "ELFIDStringAddress").Rows.Add(name + ".ELF", "FWNAME", "8", "OSCFW1.0", (0x3200).ToString());
+        Table(ds, "CalibrationScalings", "ID", "Type", "G1", "O1", "G2", "O2").Rows.Add("S1", "1", "0.5", "0", "0", "1");
+        var variables = Table(ds, "Variable", "name", "address", "byteSize");
+        var channels = Table(ds, "Channels", "FactoryName", "TabAdr", "Type", "MinGraph", "MaxGraph", "Format", "VarNameL0", "VarNameL1", "DescL0", "DescL1",
+            "Channel_ScalingID", "NByte", "Unit", "Validated", "Signed", "ELFVarType");
+        channels.Columns.Add("Oscilloscope", typeof(bool));
+        var osc = Table(ds, "TabOscilloscope", "Name", "value");
+        void Channel(string factoryName, int address, int size, bool acquired)
+        {
+            variables.Rows.Add(factoryName, address.ToString(), size.ToString());
+            channels.Rows.Add(factoryName, (channels.Rows.Count + 1).ToString(), "0", "0", "30000", "0", factoryName, factoryName, "", "", "S1", size.ToString(), "", "true", "false", "1", acquired);
+        }
+        Channel("SPEED", 0x3000, 2, true);
+        Channel("LOAD", 0x3002, 2, true);
+        string[] controls = { "XA_StartStopAddress", "XA_TriggerChannelAddressAddress", "XA_TriggerChannelVariableTypeAddress", "XA_TriggerTypeAddress",
+            "XA_TriggerChannelReferenceValueAddress", "XA_PediodAddress", "XA_PediodMultplierAddress", "XA_ChannelCountAddress", "XA_ChannelAddressListAddress",
+            "XA_DataBufferPercentageAddress", "XA_AfterTriggerEventDataBufferPercentageAddress", "XA_RecordingStatusAddress", "XA_DataAddress",
+            "XA_RecordIndexAddress", "XA_RecordCountAddress" };
+        for (int i = 0; i < controls.Length; i++)
+        {
+            string variable = "XA" + i;
+            // The trigger's reference value has the trigger channel's size, so it is written as is.
+            Channel(variable, 0x3100 + 4 * i, controls[i] == "XA_TriggerChannelReferenceValueAddress" ? 2 : 4, false);
+            osc.Rows.Add(controls[i], variable);
+        }
+        osc.Rows.Add("MaximumChannelCount", "4");
+        if (!oscilloscope) ds.Tables.Remove(osc);
+        string folder = Path.Combine(data, "DEVICE", name + ".DEV");
+        Directory.CreateDirectory(folder);
+        ds.WriteXml(Path.Combine(folder, name + ".XML"), XmlWriteMode.WriteSchema);
+    }
+
+    string Ecu(string channel)
+    {
+        string value = "";
+        ProjectLibrary.ectserver.ReadChannelValue(ProjectLibrary.MyOscilloscope.DeviceFullName, channel, ref value);
+        return value;
+    }
+
+    [Fact]
+    public void AcquisitionWithTriggerIsSetUpInTheEcuAndItsSamplesNeedTheMemoryRight()
+    {
+        Assert.Equal(MsgBoxResult.Yes, ProjectLibrary.SelectDevice(owner, "OSC"));
+        var scope = ProjectLibrary.MyOscilloscope;
+        Assert.Equal(4, scope.MaximumChannelCount);
+        Assert.Equal(new[] { "SPEED", "LOAD" }, Array.ConvertAll(scope.OscilloscopeChannels, c => c.name));
+
+        // As the main window's Start sends it: trigger on SPEED rising above 100 rpm, multiplier 2,
+        // whole buffer, half of it after the trigger, then the channels to record.
+        scope.selectedChannelFactoryNamesList.AddRange(new[] { "SPEED", "LOAD" });
+        Assert.True(scope.SendTrigger("SPEED", 1, "100"));
+        scope.SendPeriodAndDataBufferUsage(2, 100, 50);
+        Assert.True(scope.SendAcquiredChannelsList());
+        scope.SendStartCommand();
+
+        Assert.Equal("200", Ecu(scope.XA_TriggerChannelReferenceValueAddress.name));
+        Assert.Equal((0x3000).ToString(), Ecu(scope.XA_TriggerChannelAddressAddress.name));
+        Assert.Equal("1", Ecu(scope.XA_TriggerChannelVariableTypeAddress.name));
+        Assert.Equal("2", Ecu(scope.XA_ChannelCountAddress.name));
+        Assert.Equal("1", Ecu(scope.XA_StartStopAddress.name));
+        Assert.True(scope.UITriggerDataMatchECUTriggerData("SPEED", 1, "100"));
+        Assert.True(scope.UIPeriodAndDataBufferUsageDataMatchECUPeriodAndDataBufferUsageData(2, 100, 50));
+        Assert.False(scope.UIPeriodAndDataBufferUsageDataMatchECUPeriodAndDataBufferUsageData(2, 100, 40));
+
+        // The recorded samples are read as a memory area, which needs the permission key's right
+        // (bit 12); the stand-in's key grants nothing, so the read is refused.
+        var samples = new byte[2 * 4 * 8];
+        Assert.False(ProjectLibrary.ectserver.ReadMemoryArea(scope.DeviceFullName, scope.XA_DataAddress.name, (uint)samples.Length, ref samples));
+        scope.SendResetCommand();
+        Assert.Equal("2", Ecu(scope.XA_StartStopAddress.name));
+    }
+
+    [Fact]
+    public void DevicesWithoutOscilloscopeOrUnknownAreRefused()
+    {
+        // The device list offers only the devices with an oscilloscope.
+        Assert.True(ProjectLibrary.EvmeLorObj.DtbHaOscilloscopio(ProjectLibrary.EvmeLorObj.GetDevice_MainIndex("OSC")));
+        Assert.False(ProjectLibrary.EvmeLorObj.DtbHaOscilloscopio(ProjectLibrary.EvmeLorObj.GetDevice_MainIndex("PLAIN")));
+        Assert.Equal(MsgBoxResult.No, ProjectLibrary.SelectDevice(owner, "NODEVICE"));
+        Assert.Equal(MsgBoxResult.No, ProjectLibrary.SelectDevice(owner, "PLAIN"));
+        Assert.Equal(new[] { ProjectLibrary.OscilloscopeError.TheOscilloscopeDatatableIsMissing }, ProjectLibrary.OscilloscopeErrorList.ToArray());
+    }
+
+    [Fact]
+    public void BadTriggerValuesAndUnknownChannelsAreNotSent()
+    {
+        Assert.Equal(MsgBoxResult.Yes, ProjectLibrary.SelectDevice(owner, "OSC"));
+        var scope = ProjectLibrary.MyOscilloscope;
+        string triggerType = Ecu(scope.XA_TriggerTypeAddress.name);
+        Assert.False(scope.SendTrigger("SPEED", 2, "fast"));
+        Assert.False(scope.SendTrigger("NONE", 2, "100"));
+        Assert.Equal(triggerType, Ecu(scope.XA_TriggerTypeAddress.name));
+        scope.selectedChannelFactoryNamesList.AddRange(new[] { "SPEED", "NONE" });
+        Assert.False(scope.SendAcquiredChannelsList());
+        Assert.Equal(new[] { ProjectLibrary.OscilloscopeError.InvalidTriggerChannelValue, ProjectLibrary.OscilloscopeError.UnableToFindAddressChannel },
+            ProjectLibrary.OscilloscopeErrorList.ToArray());
+    }
+}
