@@ -222,7 +222,7 @@ namespace EvteLio
 		private DevComponents.DotNetBar.LabelItem separatorP;
 		private DevComponents.DotNetBar.LabelItem FilePrefixLabel;
 		private DevComponents.DotNetBar.TextBoxItem PrefixBox;
-		private DevComponents.DotNetBar.SuperGrid.GridColumn gridColumn7;
+		private DevComponents.DotNetBar.SuperGrid.GridColumn ChannelDisplayName;
 		private System.Windows.Forms.TableLayoutPanel tableLayoutPanel1;
 		private System.Windows.Forms.Timer startupTimer;
 		private DevComponents.Editors.ComboItem comboItem33;

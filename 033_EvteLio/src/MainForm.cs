@@ -477,7 +477,7 @@ namespace EvteLio
 			// The session is built from the table just filled. Only its first part, parti[0], is
 			// loaded into the chart.
 			if (CreateChartSession(this, ProjectLibrary.ActiveConfigurationChannelTable)) {
-				if (chart.LoadPartData(this, ProjectLibrary.MyOscilloscope.chartSession, 0, ProjectLibrary.MyOscilloscope.chartSession.parti[0], 0, ElneTix.CommonEnums.SIDE.NONE, false)) {
+				if (chart.LoadPartData(this, ProjectLibrary.MyOscilloscope.chartSession, 0, ProjectLibrary.MyOscilloscope.chartSession.parti[0], 0, ElneTix.CommonEnums.SIDE.MAIN, false)) {
 					//Verifica del layout della chart
 					//Verify chart layout
 					if(chart.GetSideCount() < 1) {

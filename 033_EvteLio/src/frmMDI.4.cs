@@ -55,6 +55,7 @@ namespace EvteLio
          this.channelEnablingGrid = new DevComponents.DotNetBar.SuperGrid.SuperGridControl();
          this.EnabledChannel = new DevComponents.DotNetBar.SuperGrid.GridColumn();
          this.ChannelName = new DevComponents.DotNetBar.SuperGrid.GridColumn();
+         this.ChannelDisplayName = new DevComponents.DotNetBar.SuperGrid.GridColumn();
          this.AutoScale = new DevComponents.DotNetBar.SuperGrid.GridColumn();
          this.activationBar = new DevComponents.DotNetBar.Bar();
          this.TriggerTypeLabel = new DevComponents.DotNetBar.LabelItem();
@@ -449,6 +450,7 @@ namespace EvteLio
          this.channelEnablingGrid.Name = "channelEnablingGrid";
          this.channelEnablingGrid.PrimaryGrid.Columns.Add(this.EnabledChannel);
          this.channelEnablingGrid.PrimaryGrid.Columns.Add(this.ChannelName);
+         this.channelEnablingGrid.PrimaryGrid.Columns.Add(this.ChannelDisplayName);
          this.channelEnablingGrid.PrimaryGrid.Columns.Add(this.AutoScale);
          this.channelEnablingGrid.PrimaryGrid.ShowRowHeaders = false;
          this.channelEnablingGrid.Size = new System.Drawing.Size(220, 310);
@@ -466,6 +468,11 @@ namespace EvteLio
          this.ChannelName.AutoSizeMode = DevComponents.DotNetBar.SuperGrid.ColumnAutoSizeMode.Fill;
          this.ChannelName.HeaderText = "Channel";
          this.ChannelName.Name = "ChannelName";
+         // 
+         // ChannelDisplayName
+         // 
+         this.ChannelDisplayName.AutoSizeMode = DevComponents.DotNetBar.SuperGrid.ColumnAutoSizeMode.Fill;
+         this.ChannelDisplayName.Name = "ChannelDisplayName";
          // 
          // AutoScale
          // 
