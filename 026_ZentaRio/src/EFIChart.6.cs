@@ -95,10 +95,10 @@ namespace ZentaRio
 
             if (this.SeriesData.Count() > 0)
             {
-                // A Time axis holds seconds, which are shown as a number with an optional clock
-                // form. Otherwise the axis value is turned back into an absolute date from the
-                // part start.
-                if (this.mainChart.ViewXY.XAxes[0].ValueType == AxisValueType.Time)
+                // A Time axis, and the Number axis of the oscilloscope (no date axis), hold seconds,
+                // which are shown as a number with an optional clock form. Otherwise the axis value
+                // is turned back into an absolute date from the part start.
+                if (this.mainChart.ViewXY.XAxes[0].ValueType == AxisValueType.Time || this.mainChart.ViewXY.XAxes[0].ValueType == AxisValueType.Number)
                 {
                     bool istime = false;
                     string mk = CalneZa.StringModule.NUM_to_STRINGA_decimali_significativi(this.primaryCursor.ValueAtXAxis, TimeAndFrequencyStaticClass.tolleranzaTempiCifre, ".");
@@ -143,7 +143,7 @@ namespace ZentaRio
                 {
                     bool istime = false;
 
-                    if (this.mainChart.ViewXY.XAxes[0].ValueType == AxisValueType.Time)
+                    if (this.mainChart.ViewXY.XAxes[0].ValueType == AxisValueType.Time || this.mainChart.ViewXY.XAxes[0].ValueType == AxisValueType.Number)
                     {
                         string m2k = CalneZa.StringModule.NUM_to_STRINGA_decimali_significativi(this.Cursor2.ValueAtXAxis, TimeAndFrequencyStaticClass.tolleranzaTempiCifre, ".");
                         if (this.Duration[0] > 0d)
