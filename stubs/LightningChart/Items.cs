@@ -117,7 +117,7 @@ namespace Arction.WinForms.Charting
 
         internal void FillRectangle(Graphics g, RectangleF r)
         {
-            if (Style == RectFillStyle.None || r.Width <= 0 || r.Height <= 0) return;
+            if (Style == RectFillStyle.None || !(r.Width > 0) || !(r.Height > 0)) return;
             if (GradientFill == GradientFill.Solid || Color == GradientColor)
                 using (Brush b = new SolidBrush(Color)) g.FillRectangle(b, r);
             else

@@ -434,7 +434,7 @@ namespace Arction.WinForms.Charting
             AxisX x = XAxisOf(b.AssignXAxisIndex);
             if (!b.Visible || x == null) return;
             float a = Clamp(x.ValueToCoord(b.ValueBegin)), c = Clamp(x.ValueToCoord(b.ValueEnd));
-            RectangleF r = RectangleF.FromLTRB(Math.Min(a, c), graph.Top, Math.Max(a, c), graph.Bottom);
+            RectangleF r = RectangleF.Intersect(RectangleF.FromLTRB(Math.Min(a, c), graph.Top, Math.Max(a, c), graph.Bottom), graph);
             b.Fill.FillRectangle(g, r);
             if (b.Highlighted || (b.BorderWidth > 0 && b.BorderColor.A > 0))
                 using (Pen p = new Pen(b.Highlighted ? Color.White : b.BorderColor, Math.Max(1, b.BorderWidth) + (b.Highlighted ? 1 : 0)))
