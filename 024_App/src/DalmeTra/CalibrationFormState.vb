@@ -30,7 +30,7 @@ Public Class CalibrationFormState
     ''' A bound of -1 gives an empty array rather than Nothing, so Length and For Each work before
     ''' anything is buffered.
     ''' </summary>
-    Public StepChangedBufferInfo(-1) As EvneZa.ModifiedByteInfo
+    Public StepChangedBufferInfo(-1) As CalneZa.EvneZa.ModifiedByteInfo
 
     Public richiesta_esplicita_di_caricamento As Boolean
     Public CanaliAnimazioni() As CtrlWinClass
@@ -212,7 +212,7 @@ Public Class CalibrationFormState
     Public ReferenceCalibrationIndex As Int32
 
     Public VirtualCalibration As Boolean
-    Public SessionDataLocalCopy As EvneZa.PassaggioDatiEditazioneCalibrazione
+    Public SessionDataLocalCopy As CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione
 
     Public Sub New()
         Initialize()

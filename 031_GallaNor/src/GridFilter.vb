@@ -1,0 +1,3 @@
+Public Class GridFilter
+    Inherits UserControl
+End Class
