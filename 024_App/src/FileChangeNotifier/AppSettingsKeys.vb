@@ -1,0 +1,52 @@
+Namespace FileChangeNotifier
+''' <summary>
+''' The user profile under which the editor keeps its settings (SharedData.Carica_Settaggi and
+''' Salva_Settaggi): the registry's UserName, DEFAULT when none is set. The code names it in several
+''' ways; all are the same profile.
+''' </summary>
+Module AppSettingsKeys
+    Public ReadOnly Property CurrentUserName As String
+        Get
+            If CalibrationEditor.ApplicationModule.CurrentUser = "" Then
+                CalibrationEditor.ApplicationModule.CurrentUser = CStr(CalneZa.RegistryUtilityModule.GetJalriRiaSettingRegistryValue("UserName", "DEFAULT"))
+                If CalibrationEditor.ApplicationModule.CurrentUser = "" Then CalibrationEditor.ApplicationModule.CurrentUser = "DEFAULT"
+            End If
+            Return CalibrationEditor.ApplicationModule.CurrentUser
+        End Get
+    End Property
+    Public ReadOnly Property UserName As String
+        Get
+            Return CurrentUserName
+        End Get
+    End Property
+    Public ReadOnly Property ConfigFile As String
+        Get
+            Return CurrentUserName
+        End Get
+    End Property
+    Public ReadOnly Property ApplicationKey As String
+        Get
+            Return CurrentUserName
+        End Get
+    End Property
+    Public ReadOnly Property SettingsFile As String
+        Get
+            Return CurrentUserName
+        End Get
+    End Property
+    Public ReadOnly Property SettingsKey As String
+        Get
+            Return CurrentUserName
+        End Get
+    End Property
+    Public ReadOnly Property EditorSection As String
+        Get
+            Return CurrentUserName
+        End Get
+    End Property
+
+    Public Sub WriteSetting(ByVal section As String, ByVal key As String, ByVal value As String)
+        CalibrationEditor.ApplicationModule.SharedData.Salva_Settaggi(CalibrationEditor.ApplicationModule.RemoteDeviceManagement, CalibrationEditor.ApplicationModule.CurrentAlterDevice, CurrentUserName, section, key, value, False, False)
+    End Sub
+End Module
+End Namespace

@@ -1,0 +1,22 @@
+Namespace Localization
+''' <summary>
+''' The editor's texts from the menu database (ApplicationModule.SettingsDataSet) in the current
+''' language: a form's table and the text's ID.
+''' </summary>
+Module LanguageStrings
+    Public Function GetLocalizedString(ByVal tableName As String, ByVal id As String, ByVal arg() As String) As String
+        Return CalneZa.EvneZa.GetMenuItem(CalibrationEditor.ApplicationModule.SettingsDataSet, tableName, AppState.CalibrationGlobals.LanguageCode, id, "", arg)
+    End Function
+
+    ''' <summary>
+    ''' A text of the main window's table, or the text of idDefault when id has none.
+    ''' </summary>
+    Public Function GetText(ByVal id As String, ByVal idDefault As String) As String
+        Return CalneZa.EvneZa.GetMenuItem(CalibrationEditor.ApplicationModule.SettingsDataSet, "frmMDI", AppState.CalibrationGlobals.LanguageCode, id, idDefault)
+    End Function
+
+    Public Function GetString(ByVal id As String, ByVal idDefault As String) As String
+        Return GetText(id, idDefault)
+    End Function
+End Module
+End Namespace
