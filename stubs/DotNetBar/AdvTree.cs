@@ -307,5 +307,19 @@ namespace DevComponents.Tree
         public int CommandMouseOverBackColorGradientAngle { get; set; }
         public eColorSchemePart ExpandLineColorSchemePart { get; set; }
         public new Node SelectedNode { get { return base.SelectedNode as Node; } set { base.SelectedNode = value; } }
+        float zoom = 1f;
+        Font unzoomedFont;
+        /// <summary>Scale of the drawing (1 = 100%): the tree's text is drawn at that scale.</summary>
+        public float Zoom
+        {
+            get { return zoom; }
+            set
+            {
+                if (value <= 0) return;
+                if (unzoomedFont == null) unzoomedFont = Font;
+                zoom = value;
+                Font = new Font(unzoomedFont.FontFamily, unzoomedFont.Size * value, unzoomedFont.Style);
+            }
+        }
     }
 }

@@ -36,12 +36,12 @@ Partial Module CalibrationGridHelper
                 fileFilter = "Learn calib. file (*.LRN)|*.LRN"
                 If CalibrationLoader.XmlFormatsEnabled Then fileFilter &= "|XML Learn calib. file (*.LRNX)|*.LRNX"
         End Select
-        fileFilter &= GallaNor.ECTConst.filtroAltreCalibrazioniBin
+        fileFilter &= CalneZa.ECTConst.filtroAltreCalibrazioniBin
 
 
         If CalibrationGlobals.Calibrations(calibIndex).BasicCalibrationInfo.ElfOriented Then
-            fileFilter &= GallaNor.ECTConst.filtroAltreCalibrazioniSxx_Save1
-            fileFilter &= GallaNor.ECTConst.filtroAltreCalibrazioniSxx_Save2
+            fileFilter &= CalneZa.ECTConst.filtroAltreCalibrazioniSxx_Save1
+            fileFilter &= CalneZa.ECTConst.filtroAltreCalibrazioniSxx_Save2
         End If
 
         Dim savedExt As String = ApplicationModule.SharedData.Carica_Settaggi(ApplicationModule.RemoteDeviceManagement, ApplicationModule.CurrentAlterDevice, AppSettingsKeys.ApplicationKey, "Editor", "DefaultSaveEXT" & CStr(CalibrationGlobals.Calibrations(calibIndex).Requested_Calibration_Type).Trim, False)

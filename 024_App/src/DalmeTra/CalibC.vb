@@ -1,0 +1,287 @@
+Imports CalneZa
+Imports App.Calibration
+
+Namespace DalmeTra
+''' <summary>
+''' A calibration window: its toolbars (built by ConfiguraBarra), the filters on its grids, its
+''' tooltips and the handlers that pass its events to the editor's modules.
+''' </summary>
+Partial Public Class CalibC
+
+    ''' <summary>What a toolbar item is meant to show, kept in its Tag (the item's own Visible also
+    ''' reads False while its toolbar is hidden).</summary>
+    Private Class ToolbarItemAuxInfo
+        Public Visible As Boolean = True
+        Public Enabled As Boolean = True
+    End Class
+
+    Public BPGrid_Row0_Filter As GridFilter
+    Public BPGrid_Column0_Filter As GridFilter
+
+    Public Bp1_Selezionato_Base1 As Integer
+    Public Bp2_Selezionato_Base1 As Integer
+    Public SituazioneArrayCalibrazione As EvneZa.SituazioneArrayCalibrazioneType
+    Public MemoDatiPrimaDellaConferma(,) As Integer
+    Public MemoDatiPrimaDellaConfermaValidi As Boolean
+    Public extern_inibisci_evento_modifica_selezione As Boolean
+    Public eventEnabled As Boolean = True
+    Public Sto_Evidenziando_Differenze As Boolean
+    Public Pre_Richiesta_editazione_Valore_o_Caricamento_Array_in_corso As Boolean
+
+    ' The value fields of the grid toolbar (ConfiguraBarra puts them on ToolStripVettore).
+    Public correzione_percentuale_valore As New ToolStripTextBox("correzione_percentuale_valore")
+    Public correzione_percentuale_valore_etichetta As New ToolStripLabel("%")
+    Public correzione_percentuale_valore_separatore As New ToolStripSeparator
+    Public correzione_assoluta_valore As New ToolStripTextBox("correzione_assoluta_valore")
+    Public correzione_assoluta_valore_etichetta As New ToolStripLabel("+/-")
+    Public correzione_assoluta_valore_separatore As New ToolStripSeparator
+    Public Valore_input_diretto As New ToolStripTextBox("Valore_input_diretto")
+    Public Valore_input_diretto_separatore As New ToolStripSeparator
+    Public BP3D_Label As New ToolStripLabel
+    Public BP3D_TEXT As New ToolStripTextBox("BP3D_TEXT")
+    Public BP3D_Separator As New ToolStripSeparator
+
+    Private toolTipComponent As ToolTip
+    Private superTooltipComponent As DevComponents.DotNetBar.SuperTooltip
+
+    Public Sub New(ByVal windowIndex As Integer, ByVal host As Control)
+        InitializeComponent()
+        myWindowIndex = windowIndex
+        Grid_Filter = New GridFilter(Grid_New)
+        BPGrid_Row0_Filter = New GridFilter(BPGrid_Row0)
+        BPGrid_Column0_Filter = New GridFilter(BPGrid_Column0)
+    End Sub
+
+#Region "Tooltips"
+    Private Sub SetToolTipComponent(ByVal value As ToolTip)
+        toolTipComponent = value
+    End Sub
+    Private Function GetToolTipComponent() As ToolTip
+        Return toolTipComponent
+    End Function
+    Private Sub SetSuperTooltip(ByVal value As DevComponents.DotNetBar.SuperTooltip)
+        superTooltipComponent = value
+    End Sub
+    Private Function GetSuperTooltip() As DevComponents.DotNetBar.SuperTooltip
+        Return superTooltipComponent
+    End Function
+    Private Sub SetUpdateTimer(ByVal value As Timer)
+        UpdateTimer = value
+    End Sub
+    Public ReadOnly Property ToolTip1 As ToolTip
+        Get
+            Return toolTipComponent
+        End Get
+    End Property
+    Public ReadOnly Property ToolTip_main As ToolTip
+        Get
+            Return toolTipComponent
+        End Get
+    End Property
+    Public Function ToolTipManager() As ToolTip
+        Return toolTipComponent
+    End Function
+    Public Function GetToolTip() As ToolTip
+        Return toolTipComponent
+    End Function
+    Public Function SuperTooltipProvider() As DevComponents.DotNetBar.SuperTooltip
+        Return superTooltipComponent
+    End Function
+#End Region
+
+#Region "Toolbars"
+    Private Shared Function AuxInfo(ByVal item As ToolStripItem) As ToolbarItemAuxInfo
+        If TypeOf item.Tag Is ToolbarItemAuxInfo Then Return DirectCast(item.Tag, ToolbarItemAuxInfo)
+        Dim info As New ToolbarItemAuxInfo
+        item.Tag = info
+        Return info
+    End Function
+
+    Public Sub SetToolbarItemVisibility(ByVal item As ToolStripItem, ByVal visible As Boolean)
+        If item Is Nothing Then Exit Sub
+        AuxInfo(item).Visible = visible
+        item.Visible = visible
+    End Sub
+
+    Public Function GetToolbarItemVisibility(ByVal item As ToolStripItem) As Boolean
+        If item Is Nothing Then Return False
+        Return AuxInfo(item).Visible
+    End Function
+
+    Public Sub SetToolbarItemEnable(ByVal item As ToolStripItem, ByVal enabled As Boolean)
+        If item Is Nothing Then Exit Sub
+        AuxInfo(item).Enabled = enabled
+        item.Enabled = enabled
+    End Sub
+
+    Public Function GetToolbarItemEnable(ByVal item As ToolStripItem) As Boolean
+        If item Is Nothing Then Return False
+        Return AuxInfo(item).Enabled
+    End Function
+
+    ''' <summary>
+    ''' Puts the grid's commands on ToolStripVettore and the 2D chart's on MenuStrip2d: each button's
+    ''' key is BUTTON and its number, which is also its picture's index in ToolbarImages where there
+    ''' is one; its tooltip is its text of the calibration window's menu table.
+    ''' </summary>
+    Public Sub ConfiguraBarra()
+        ToolStripVettore.Items.Clear()
+        ToolStripVettore.ImageList = CalibrationEditor.ApplicationModule.ToolbarImages
+        For Each number As Integer In {1, 2, 3, 4, 5, 6, 7, 8, 9, 24, 10, 11, 12, 13, 14, 20, 201, 21, 23, 26, 40}
+            AddToolbarButton(ToolStripVettore, number)
+        Next
+        ToolStripVettore.Items.Add(New ToolStripSeparator With {.Name = "SEPARATOREMODIFICHE"})
+        ToolStripVettore.Items.AddRange(New ToolStripItem() {correzione_percentuale_valore_etichetta, correzione_percentuale_valore, correzione_percentuale_valore_separatore,
+                                                           correzione_assoluta_valore_etichetta, correzione_assoluta_valore, correzione_assoluta_valore_separatore,
+                                                           Valore_input_diretto, Valore_input_diretto_separatore, BP3D_Label, BP3D_TEXT, BP3D_Separator})
+        For Each box As ToolStripTextBox In {correzione_percentuale_valore, correzione_assoluta_valore, Valore_input_diretto, BP3D_TEXT}
+            box.AutoSize = False
+            box.Width = 60
+        Next
+
+        MenuStrip2d.Items.Clear()
+        MenuStrip2d.ImageList = CalibrationEditor.ApplicationModule.ToolbarImages
+        For Each number As Integer In {15, 16, 17, 18, 19, 32}
+            AddToolbarButton(MenuStrip2d, number)
+        Next
+        MenuStrip2d.Items.Add(New ToolStripButton With {.Name = "BALV", .Image = My.Resources.allinea_dx, .CheckOnClick = False})
+        MenuStrip2d.Items.Add(New ToolStripButton With {.Name = "BALH", .Image = My.Resources.allinea_basso, .CheckOnClick = False})
+        For Each item As ToolStripItem In MenuStrip2d.Items
+            ToolbarHelpers.ToolbarItemHelper.settabletooltipstexts(item)
+        Next
+    End Sub
+
+    Private Sub AddToolbarButton(ByVal toolbar As ToolStrip, ByVal number As Integer)
+        Dim button As New ToolStripButton
+        button.Name = "BUTTON" & number.ToString("00")
+        button.DisplayStyle = ToolStripItemDisplayStyle.Image
+        If toolbar.ImageList IsNot Nothing AndAlso number < toolbar.ImageList.Images.Count Then button.ImageIndex = number
+        toolbar.Items.Add(button)
+        ToolbarHelpers.ToolbarItemHelper.settabletooltipstexts(button)
+        AuxInfo(button)
+    End Sub
+
+    Private Sub ToolStripVettore_ItemClicked(ByVal sender As Object, ByVal e As ToolStripItemClickedEventArgs) Handles ToolStripVettore.ItemClicked
+        If e.ClickedItem.Name.StartsWith("BUTTON") Then CalibrationEditor2.CalibrationFormHelper.DispatchButtonCommand(myWindowIndex, e.ClickedItem.Name)
+    End Sub
+
+    Private Sub MenuStrip2d_ItemClicked(ByVal sender As Object, ByVal e As ToolStripItemClickedEventArgs) Handles MenuStrip2d.ItemClicked
+        CalibrationEditor2.CalibrationFormHelper.HandleToolbarCommand(myWindowIndex, e.ClickedItem.Name)
+    End Sub
+#End Region
+
+#Region "Called by the editor's modules"
+    ''' <summary>The compare with the other window or the reference calibration is evaluated again.</summary>
+    Public Sub ValutaCompare()
+        Calibration.Comparison.ComparisonHelpers.RefreshCompareView(myWindowIndex, False, False)
+    End Sub
+
+    ''' <summary>The search menu shows only when a calibration is loaded in this window.</summary>
+    Public Sub VerificaVisiblityRicerca()
+        With AppState.CalibrationGlobals.Calibrations(myWindowIndex)
+            RICERCATO_Channel.Visible = .FormLoaded And .CalibrazioneCaricata
+            Ricercato_Separator.Visible = RICERCATO_Channel.Visible
+        End With
+    End Sub
+
+    ''' <summary>The edit menu shows for a loaded map whose breakpoints are not being edited.</summary>
+    Public Sub VerificaVisiblityModificaMenu()
+        With AppState.CalibrationGlobals.Calibrations(myWindowIndex)
+            modificamenu.Visible = .FormLoaded And .CalibrazioneCaricata And .Vettoreflag And Not .BPsInFaseEditazione
+        End With
+    End Sub
+
+    ''' <summary>Selects the object objectIndex in the tree of groups and objects.</summary>
+    Public Sub RicercaVariabilePerIndice(ByVal objectIndex As Integer)
+        AppState.CalibrationGlobals.Calibrations(myWindowIndex).indice_oggetto = objectIndex
+        CalibrationEditor2.CalibrationFormHelper.TrySelectTreeObject(myWindowIndex)
+    End Sub
+
+    Public Sub ElencoGruppiEOggettiTreeDEV_SelectionChanged_Code()
+        CalibrationGridHelper.OnTreeNodeSelected(myWindowIndex, False, False)
+    End Sub
+
+    Private Sub ElencoGruppiEOggettiTreeDEV_AfterSelect(ByVal sender As Object, ByVal e As TreeViewEventArgs) Handles ElencoGruppiEOggettiTreeDEV.AfterSelect
+        If extern_inibisci_evento_modifica_selezione Then Exit Sub
+        ElencoGruppiEOggettiTreeDEV_SelectionChanged_Code()
+    End Sub
+
+    ''' <summary>The 2D chart's series take the colours of the grid's rows.</summary>
+    Public Sub ColoriGrafico2d()
+        StripGrafico.Refresh()
+    End Sub
+
+    ''' <summary>The info bar shows whether this window's calibration is on line.</summary>
+    Public Sub EvidenziaComunicazioneInInfoBar_finestra()
+        ApplicationState.CalibrationWindowModule.RefreshCommunicationHighlights()
+    End Sub
+
+    ''' <summary>A sort of the tree's columns: the selection is shown again.</summary>
+    Public Sub Treenodecellsorted(ByVal sender As Object, ByVal e As EventArgs)
+        If ElencoGruppiEOggettiTreeDEV.SelectedNode IsNot Nothing Then ElencoGruppiEOggettiTreeDEV.SelectedNode.EnsureVisible()
+    End Sub
+
+    Public Sub MainSplitContainer1_SplitterMoved(ByVal sender As Object, ByVal e As SplitterEventArgs)
+        CalibrationWorkspace.WorkspaceStorage.ExportWorkspace()
+    End Sub
+
+    ''' <summary>An on-line calibration window closes its communication.</summary>
+    Public Sub ChiusuraComunicazioneFinestra()
+        With AppState.CalibrationGlobals.Calibrations(myWindowIndex)
+            If .FormLoaded AndAlso AppState2.CalibrationEditorModule.IsOnline Then .CloseCommunication()
+        End With
+    End Sub
+
+    ''' <summary>The split between the grid and the 3D chart is halved along its orientation.</summary>
+    Public Sub RegolaSplitteDistance3d()
+        Try
+            If SplitGridE3d.Orientation = Orientation.Vertical Then
+                SplitGridE3d.SplitterDistance = CInt(SplitGridE3d.Width / 2)
+            Else
+                SplitGridE3d.SplitterDistance = CInt(SplitGridE3d.Height / 2)
+            End If
+        Catch ex As Exception
+            CommonModuleAC.SuperDebugPrint(ex.Message)
+        End Try
+    End Sub
+#End Region
+
+#Region "Events of the 3D chart and the map"
+    ''' <summary>Vertical 3D alignment: saved as Editor_3DChart_Alignment Vertical = "1".</summary>
+    Private Sub ButtonALV_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonALV.Click
+        SetAlignment3d(Orientation.Vertical, True, "1")
+    End Sub
+
+    ''' <summary>Horizontal 3D alignment: saved as Editor_3DChart_Alignment Vertical = "0".</summary>
+    Private Sub ButtonALH_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonALH.Click
+        SetAlignment3d(Orientation.Horizontal, False, "0")
+    End Sub
+
+    Private Sub SetAlignment3d(ByVal orientation As Orientation, ByVal vertical As Boolean, ByVal setting As String)
+        SplitGridE3d.Orientation = orientation
+        CalibrationEditor.ApplicationModule.Vertical3DAlignment = vertical
+        ChartVisibilityHelpers.ChartVisibilityService.GeneraGrafico3d(myWindowIndex, False)
+        RegolaSplitteDistance3d()
+        CalibrationEditor.ApplicationModule.SharedData.Salva_Settaggi(CalibrationEditor.ApplicationModule.RemoteDeviceManagement, CalibrationEditor.ApplicationModule.CurrentAlterDevice, FileChangeNotifier.AppSettingsKeys.CurrentUserName, "Editor_3DChart_Alignment", "Vertical", setting, False, False)
+    End Sub
+
+    ''' <summary>Once the window is loaded, the 3D chart's panels are laid out again and, with valid
+    ''' data, the chart is refreshed.</summary>
+    Private Sub Chart3d_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles Chart3d.Resize
+        If myWindowIndex < 0 OrElse AppState.CalibrationGlobals.Calibrations Is Nothing Then Exit Sub
+        With AppState.CalibrationGlobals.Calibrations(myWindowIndex)
+            If Not .FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE Then Exit Sub
+            ChartVisibilityHelpers.ChartVisibilityService.ArrangeChart3d(myWindowIndex)
+            If .CalibrazioneCaricata Then Chart3d.Refresh()
+        End With
+    End Sub
+
+    ''' <summary>The zoom label shows the value in percent and the map tree is zoomed to it.</summary>
+    Private Sub trackBarZoom_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles trackBarZoom.ValueChanged
+        labelZoom.Text = trackBarZoom.Value & "%"
+        AlberoMappa.Zoom = CSng(trackBarZoom.Value / 100)
+    End Sub
+#End Region
+
+End Class
+End Namespace
