@@ -180,6 +180,14 @@ Public Class SyneBex
         DLL = -1000
         CAUSA_INDETERMINATA = 100
         CHECKSUM_ERRATA = 101
+        ' Reasons of the permission-key reading that the calibration editor reports.
+        COMUNICAZIONE_OK = 1
+        INDECISO = 102
+        CANCELLATO_DAUTENTE = 103
+        NESSUNA_USB_KEY = 104
+        USB_KEY_NON_LEGGIBILE = 105
+        AUTORIZZAZIONE_INVALIDA = 106
+        ERRORE_AUTORIZZAZIONE = 107
     End Enum
 
     ''' <summary>

@@ -82,6 +82,17 @@ Module CalibrationGlobals
 
 #End Region
 
+    ''' <summary>The calibration windows, as the editor's modules also call them.</summary>
+    Public ReadOnly Property CalibEditors As DalmeTra.CalibC()
+        Get
+            Return CalibrationMenus
+        End Get
+    End Property
+
+    Public Sub SetTableModified(ByVal indice_ui As Integer, ByVal value As Boolean)
+        IsTableModified(indice_ui) = value
+    End Sub
+
     Public NewMapSetupCount As Integer
     Public NewMapLearnCount As Integer
 #Region "menu"

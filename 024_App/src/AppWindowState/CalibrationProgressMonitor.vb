@@ -42,6 +42,7 @@ Module CalibrationProgressMonitor
     Public DeviceListChanged As Boolean
     Public ChartModeRequested As Boolean
     Public AnimationSuspended As Boolean
+    Public F8LogicRequested As Boolean
     Public WorkspaceRestoreEnabled As Boolean = True
     Public CurrentWindowState As Integer
     Public RestartAndRestore As Integer

@@ -638,5 +638,17 @@ Module ApplicationModule
 
 #End Region
 
+  ''' <summary>The grid values of the calibration windows, as the grid code also calls them.</summary>
+  Public ReadOnly Property VectorView As TalvaLor.ContenutoArray
+    Get
+      Return ContentArray
+    End Get
+  End Property
+
+  ''' <summary>Another tool changed the common editor settings: they are read again.</summary>
+  Public Sub UpdateUiState()
+    LoadSettings()
+  End Sub
+
 End Module
 End Namespace

@@ -81,10 +81,10 @@ Partial Module CalibrationGridHelper
         ' The converted value is used only for display. The vectors keep the raw byte.
         CaricatoComeDouble = CDbl(ConvertRawValue(byte_temp, .riga(3), .BytesSingolaVar, .Signed))
         ' 1 indica che è una word, quindi tutta la lunghezza della riga (.Bp1Count)
-        CalibrationEditor.ApplicationModule.ContentArray.set_Vettore_visualizzato(key_gruppo, 1, CicloContatore + 1, byte_temp)
+        CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(key_gruppo, 1, CicloContatore + 1) = byte_temp
         ' Displayed and default vectors get the same raw value, so right after loading no cell
         ' differs from its default.
-        CalibrationEditor.ApplicationModule.ContentArray.set_Vettore_default(key_gruppo, 1, CicloContatore + 1, byte_temp)
+        CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(key_gruppo, 1, CicloContatore + 1) = byte_temp
         SetCellDisplayValue(key_gruppo, 1, CicloContatore + 1, CaricatoComeDouble, indice_oggetto, 3)
       Next
 
@@ -159,7 +159,7 @@ Partial Module CalibrationGridHelper
     Calibrations(key_gruppo).LastDatoX_Grid(1) = ""
     Calibrations(key_gruppo).LastDatoX_Grid(2) = ""
 
-    CalibrationEditor.ApplicationModule.ContentArray.set_Vettore_colori(key_gruppo, 0, 0, ECTConst.COLORE_VALORI)
+    CalibrationEditor.ApplicationModule.ContentArray.Vettore_colori(key_gruppo, 0, 0) = ECTConst.COLORE_VALORI
 
     ' Skipped when called from unlock, so the memo and toolbar state set before the unlock survive
     ' the reload.
@@ -255,10 +255,10 @@ Partial Module CalibrationGridHelper
         CaricatoComeDouble = CDbl(ConvertRawValue(byte_temp, .riga(3), .BytesSingolaVar, .Signed))
         '' memorizza dato numerico nel vettore
         ' 1 indica che è una word, quindi tutta la lunghezza della riga (.Bp1Count)
-        CalibrationEditor.ApplicationModule.ContentArray.set_Vettore_visualizzato(key_gruppo, 1, CicloContatore + 1, CInt(byte_temp))
+        CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(key_gruppo, 1, CicloContatore + 1) = CInt(byte_temp)
         ' Displayed and default vectors get the same raw value, so right after loading no cell
         ' differs from its default.
-        CalibrationEditor.ApplicationModule.ContentArray.set_Vettore_default(key_gruppo, 1, CicloContatore + 1, CInt(byte_temp))
+        CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(key_gruppo, 1, CicloContatore + 1) = CInt(byte_temp)
 
         SetCellDisplayValue(key_gruppo, 1, CicloContatore + 1, CaricatoComeDouble, indice_oggetto, 3)
       Next
@@ -338,7 +338,7 @@ Partial Module CalibrationGridHelper
     Calibrations(key_gruppo).LastDatoX_Grid(1) = ""
     Calibrations(key_gruppo).LastDatoX_Grid(2) = ""
 
-    CalibrationEditor.ApplicationModule.ContentArray.set_Vettore_colori(key_gruppo, 0, 0, ECTConst.COLORE_VALORI)
+    CalibrationEditor.ApplicationModule.ContentArray.Vettore_colori(key_gruppo, 0, 0) = ECTConst.COLORE_VALORI
 
 
     ' Skipped when called from unlock, so the memo and toolbar state set before the unlock survive

@@ -82,10 +82,10 @@ Partial Module CalibrationGridHelper
 
             ' Header row cells start at column 1, and each holds its index plus ZoomLevel. With
             ' ZoomLevel 1 and Bp1Count 4 they read 1 to 4.
-            CalibrationEditor.ApplicationModule.ContentArray.set_Vettore_visualizzato(NumFinestra, 0, i + 1, CELLA_valore)
+            CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(NumFinestra, 0, i + 1) = CELLA_valore
 
             ' The default copy gets the same value as the displayed one, so both start equal.
-            CalibrationEditor.ApplicationModule.ContentArray.set_Vettore_default(NumFinestra, 0, i + 1, CELLA_valore)
+            CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(NumFinestra, 0, i + 1) = CELLA_valore
 
             'METTE IL VALORE
             SetCellDisplayValue(NumFinestra, 0, i + 1, CELLA_valore_double, ind_ogg, 3)
@@ -109,9 +109,9 @@ Partial Module CalibrationGridHelper
 
             ' Header column cells start at row 1 and use the same index plus ZoomLevel rule as the
             ' header row.
-            CalibrationEditor.ApplicationModule.ContentArray.set_Vettore_visualizzato(NumFinestra, i + 1, 0, CELLA_valore)
+            CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(NumFinestra, i + 1, 0) = CELLA_valore
 
-            CalibrationEditor.ApplicationModule.ContentArray.set_Vettore_default(NumFinestra, i + 1, 0, CELLA_valore)
+            CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(NumFinestra, i + 1, 0) = CELLA_valore
 
             'METTE IL VALORE
             SetCellDisplayValue(NumFinestra, i + 1, 0, CELLA_valore_double, ind_ogg, 4)
@@ -145,8 +145,8 @@ Partial Module CalibrationGridHelper
                 ' the signedness. Both stored vectors keep the raw value.
                 CELLA_valore_double = ConvertRawValue(CELLA_valore, ogg.riga(2), ogg.BytesSingolaVar, ogg.Signed)
 
-                CalibrationEditor.ApplicationModule.ContentArray.set_Vettore_visualizzato(NumFinestra, i, j, CELLA_valore)
-                CalibrationEditor.ApplicationModule.ContentArray.set_Vettore_default(NumFinestra, i, j, CELLA_valore)
+                CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(NumFinestra, i, j) = CELLA_valore
+                CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(NumFinestra, i, j) = CELLA_valore
 
                 SetCellDisplayValue(NumFinestra, i, j, CELLA_valore_double, ind_ogg, 2)
 
@@ -238,7 +238,7 @@ Partial Module CalibrationGridHelper
         AppState.CalibrationGlobals.Calibrations(NumFinestra).LastDatoX_Grid(2) = ""
 
         'Perchè solo la arancio è selected per default e non anche le altre
-        CalibrationEditor.ApplicationModule.ContentArray.set_Vettore_colori(NumFinestra, 0, 0, ECTConst.COLORE_VALORI)
+        CalibrationEditor.ApplicationModule.ContentArray.Vettore_colori(NumFinestra, 0, 0) = ECTConst.COLORE_VALORI
 
 
         ' Skipped when the call comes from the index bar.

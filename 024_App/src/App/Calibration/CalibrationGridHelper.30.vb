@@ -58,9 +58,9 @@ Partial Module CalibrationGridHelper
                     Ing_value = ConvertRawValue(binValue, objDesc.riga(3), objDesc.BytesSingolaVar, objDesc.Signed)
                     ' CInt raises OverflowException for raw values above Integer.MaxValue, and
                     ' this call sits outside the Try.
-                    ApplicationModule.VectorView.set_Vettore_visualizzato(e, 0, (i + 1), CInt(binValue))
+                    ApplicationModule.VectorView.Vettore_visualizzato(e, 0, (i + 1)) = CInt(binValue)
                     ' The displayed and default copies start out identical.
-                    ApplicationModule.VectorView.set_Vettore_default(e, 0, (i + 1), CInt(binValue))
+                    ApplicationModule.VectorView.Vettore_default(e, 0, (i + 1)) = CInt(binValue)
                     SetCellDisplayValue(e, 0, (i + 1), Ing_value, m, 3)
                 Next
                 rowIndex += objDesc.Bp1Count
@@ -72,8 +72,8 @@ Partial Module CalibrationGridHelper
                         binValue = CType(0, UInt64)
                     End Try
                     Ing_value = ConvertRawValue(binValue, objDesc.riga(4), objDesc.BytesSingolaVar, objDesc.Signed)
-                    ApplicationModule.VectorView.set_Vettore_visualizzato(e, (i + 1), 0, CInt(binValue))
-                    ApplicationModule.VectorView.set_Vettore_default(e, (i + 1), 0, CInt(binValue))
+                    ApplicationModule.VectorView.Vettore_visualizzato(e, (i + 1), 0) = CInt(binValue)
+                    ApplicationModule.VectorView.Vettore_default(e, (i + 1), 0) = CInt(binValue)
                     SetCellDisplayValue(e, (i + 1), 0, Ing_value, m, 4)
                 Next
                 rowIndex += objDesc.Bp2Count
@@ -108,8 +108,8 @@ Partial Module CalibrationGridHelper
                         binValue = CType(0, UInt64)
                     End Try
                     Ing_value = ConvertRawValue(binValue, objDesc.riga(3), objDesc.BytesSingolaVar, objDesc.Signed)
-                    ApplicationModule.VectorView.set_Vettore_visualizzato(e, 0, (i + 1), CInt(binValue))
-                    ApplicationModule.VectorView.set_Vettore_default(e, 0, (i + 1), CInt(binValue))
+                    ApplicationModule.VectorView.Vettore_visualizzato(e, 0, (i + 1)) = CInt(binValue)
+                    ApplicationModule.VectorView.Vettore_default(e, 0, (i + 1)) = CInt(binValue)
                     SetCellDisplayValue(e, 0, (i + 1), Ing_value, m, 3)
                 Next
                 rowIndex += objDesc.Bp1Count
@@ -121,8 +121,8 @@ Partial Module CalibrationGridHelper
                         binValue = CType(0, UInt64)
                     End Try
                     Ing_value = ConvertRawValue(binValue, objDesc.riga(4), objDesc.BytesSingolaVar, objDesc.Signed)
-                    ApplicationModule.VectorView.set_Vettore_visualizzato(e, (i + 1), 0, CInt(binValue))
-                    ApplicationModule.VectorView.set_Vettore_default(e, (i + 1), 0, CInt(binValue))
+                    ApplicationModule.VectorView.Vettore_visualizzato(e, (i + 1), 0) = CInt(binValue)
+                    ApplicationModule.VectorView.Vettore_default(e, (i + 1), 0) = CInt(binValue)
                     SetCellDisplayValue(e, (i + 1), 0, Ing_value, m, 4)
                 Next
                 rowIndex += objDesc.Bp2Count
@@ -177,8 +177,8 @@ Partial Module CalibrationGridHelper
                     binValue = CType(0, UInt64)
                 End Try
                 Ing_value = ConvertRawValue(binValue, objDesc.riga(2), objDesc.BytesSingolaVar, objDesc.Signed)
-                ApplicationModule.VectorView.set_Vettore_visualizzato(e, t, i, CInt(binValue))
-                ApplicationModule.VectorView.set_Vettore_default(e, t, i, CInt(binValue))
+                ApplicationModule.VectorView.Vettore_visualizzato(e, t, i) = CInt(binValue)
+                ApplicationModule.VectorView.Vettore_default(e, t, i) = CInt(binValue)
                 SetCellDisplayValue(e, t, i, Ing_value, m, 2)
             Next
         Next
@@ -254,7 +254,7 @@ Partial Module CalibrationGridHelper
         ApplyComparisonHighlight(e, True, change_flag_temp, False)
         CalibrationGlobals.Calibrations(e).LastDatoX_Grid(1) = ""
         CalibrationGlobals.Calibrations(e).LastDatoX_Grid(2) = ""
-        ApplicationModule.VectorView.set_Vettore_colori(e, 0, 0, ECTConst.COLORE_VALORI)
+        ApplicationModule.VectorView.Vettore_colori(e, 0, 0) = ECTConst.COLORE_VALORI
         ' Callers passing o = True keep the current pre-confirm memo and toolbar state.
         If o = False Then
             ResetPreConfirmMemo(e)

@@ -98,8 +98,8 @@ Partial Module CalibrationGridHelper
             ' Column 0 holds the row names, so breakpoint ii goes to column ii + 1. Row 0 is the
             ' axis and row 1 holds the values. CInt throws OverflowException for a raw value above
             ' Integer.MaxValue.
-            CalibrationEditor.ApplicationModule.VectorView.set_Vettore_visualizzato(i_cal, 0, ii + 1, CInt(value_shared))
-            CalibrationEditor.ApplicationModule.VectorView.set_Vettore_default(i_cal, 0, ii + 1, CInt(value_shared))
+            CalibrationEditor.ApplicationModule.VectorView.Vettore_visualizzato(i_cal, 0, ii + 1) = CInt(value_shared)
+            CalibrationEditor.ApplicationModule.VectorView.Vettore_default(i_cal, 0, ii + 1) = CInt(value_shared)
             SetCellDisplayValue(i_cal, 0, ii + 1, valore_riga_intervallo1, i_oggetto, 3)
 
         Next ii
@@ -113,8 +113,8 @@ Partial Module CalibrationGridHelper
 
             valore_riga_intervallo_2 = ConvertRawValue(value, v_userCalClass2.riga(2), DirectCast(v_userCalClass2, OggettoDescrittoreClass).BytesSingolaVar, DirectCast(v_userCalClass2, OggettoDescrittoreClass).Signed)
 
-            CalibrationEditor.ApplicationModule.VectorView.set_Vettore_visualizzato(i_cal, 1, ii + 1, CInt(value))
-            CalibrationEditor.ApplicationModule.VectorView.set_Vettore_default(i_cal, 1, ii + 1, CInt(value))
+            CalibrationEditor.ApplicationModule.VectorView.Vettore_visualizzato(i_cal, 1, ii + 1) = CInt(value)
+            CalibrationEditor.ApplicationModule.VectorView.Vettore_default(i_cal, 1, ii + 1) = CInt(value)
 
             SetCellDisplayValue(i_cal, 1, ii + 1, valore_riga_intervallo_2, i_oggetto, 2)
 
@@ -219,7 +219,7 @@ Partial Module CalibrationGridHelper
         AppState.CalibrationGlobals.Calibrations(i_cal).LastDatoX_Grid(1) = ""
         AppState.CalibrationGlobals.Calibrations(i_cal).LastDatoX_Grid(2) = ""
 
-        CalibrationEditor.ApplicationModule.VectorView.set_Vettore_colori(i_cal, 0, 0, ECTConst.COLORE_VALORI)
+        CalibrationEditor.ApplicationModule.VectorView.Vettore_colori(i_cal, 0, 0) = ECTConst.COLORE_VALORI
 
         If Not bInterpolateUnsupportedValue4F4 Then
             ResetPreConfirmMemo(i_cal)

@@ -23,7 +23,7 @@ Partial Module CalibrationGridHelper
         ' returns False.
         If CalibrationGlobals.Calibrations(ind_form).memberCompareMode = ECTClassFORM.MemberCompareEnum.memberValue Then
 
-            Return ApplicationModule.ContentArray.Vettore(ind_form, dataRow, dataCol) = ApplicationModule.ContentArray.Vettore(i_curva1, dataRow, dataCol)
+            Return ApplicationModule.ContentArray.Vettore_visualizzato(ind_form, dataRow, dataCol) = ApplicationModule.ContentArray.Vettore_visualizzato(i_curva1, dataRow, dataCol)
 
         End If
 
@@ -47,7 +47,7 @@ Partial Module CalibrationGridHelper
             elemento_array1 = CalibrationGlobals.Calibrations(ind_form).indice_ultimo_oggetto_selezionato
             col1 = GetDataTypeCode(ind_form, elemento_array1, dataRow, dataCol)
             With CalibrationGlobals.Calibrations(ind_form).OGGETTI_ARRAY(elemento_array1)
-                col1_phy_value = .riga(col1).Scaling.Bintoing_X(CType(ApplicationModule.ContentArray.Vettore(ind_form, dataRow, dataCol), UInt64), .BytesSingolaVar, .Signed)
+                col1_phy_value = .riga(col1).Scaling.Bintoing_X(CType(ApplicationModule.ContentArray.Vettore_visualizzato(ind_form, dataRow, dataCol), UInt64), .BytesSingolaVar, .Signed)
                 col1_str_value = FORMATTA_VALORE(col1_phy_value, .riga(col1).Format)
             End With
 
@@ -55,7 +55,7 @@ Partial Module CalibrationGridHelper
             elemento_array2 = CalibrationGlobals.Calibrations(i_curva1).indice_ultimo_oggetto_selezionato
             col2 = GetDataTypeCode(i_curva1, elemento_array2, dataRow, dataCol)
             With CalibrationGlobals.Calibrations(i_curva1).OGGETTI_ARRAY(elemento_array2)
-                col2_phy_value = .riga(col2).Scaling.Bintoing_X(CType(ApplicationModule.ContentArray.Vettore(i_curva1, dataRow, dataCol), UInt64), .BytesSingolaVar, .Signed)
+                col2_phy_value = .riga(col2).Scaling.Bintoing_X(CType(ApplicationModule.ContentArray.Vettore_visualizzato(i_curva1, dataRow, dataCol), UInt64), .BytesSingolaVar, .Signed)
                 col2_str_value = FORMATTA_VALORE(col2_phy_value, .riga(col2).Format)
             End With
 
@@ -153,9 +153,9 @@ Partial Module CalibrationGridHelper
             ' from this form's stored content. The new value always comes from
             ' Vettore_visualizzato.
             If CalibrationGlobals.Calibrations(ind_form).ReferenceCalibrationLoaded Then
-                vecchio_valore = ApplicationModule.ContentArray.Vettore(CalibrationGlobals.Calibrations(ind_form).ReferenceCalibrationIndex, ind_x, ind_y)
+                vecchio_valore = ApplicationModule.ContentArray.Vettore_visualizzato(CalibrationGlobals.Calibrations(ind_form).ReferenceCalibrationIndex, ind_x, ind_y)
             Else
-                vecchio_valore = ApplicationModule.ContentArray.Vettore(ind_form, ind_x, ind_y) ' V6.5.001 29/04/2013	
+                vecchio_valore = ApplicationModule.ContentArray.Vettore_visualizzato(ind_form, ind_x, ind_y) ' V6.5.001 29/04/2013	
             End If
 
 

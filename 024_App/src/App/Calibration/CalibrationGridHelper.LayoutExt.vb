@@ -112,8 +112,8 @@ Partial Module CalibrationGridHelper
         dvalue = valoreAsse
 
         ' Grid column 0 holds the row captions, so point k goes in column k + 1.
-        CalibrationEditor.ApplicationModule.ContentArray.set_Vettore_visualizzato(eIndiceTabella, 0, Indice_punto_dati + 1, CInt(valoreAsse))
-        CalibrationEditor.ApplicationModule.ContentArray.set_Vettore_default(eIndiceTabella, 0, Indice_punto_dati + 1, CInt(valoreAsse))
+        CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(eIndiceTabella, 0, Indice_punto_dati + 1) = CInt(valoreAsse)
+        CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(eIndiceTabella, 0, Indice_punto_dati + 1) = CInt(valoreAsse)
 
         SetCellDisplayValue(eIndiceTabella, 0, Indice_punto_dati + 1, dvalue, mIndiceOggetto, 3)
       Next
@@ -141,8 +141,8 @@ Partial Module CalibrationGridHelper
         ' The raw addr goes into the content arrays, not the scaled dvalue, and displayed and
         ' default copies start equal. CInt throws OverflowException for raw values above
         ' 2147483647.
-        CalibrationEditor.ApplicationModule.ContentArray.set_Vettore_visualizzato(eIndiceTabella, 1, Indice_punto_dati + 1, CInt(addr))
-        CalibrationEditor.ApplicationModule.ContentArray.set_Vettore_default(eIndiceTabella, 1, Indice_punto_dati + 1, CInt(addr))
+        CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(eIndiceTabella, 1, Indice_punto_dati + 1) = CInt(addr)
+        CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(eIndiceTabella, 1, Indice_punto_dati + 1) = CInt(addr)
 
         SetCellDisplayValue(eIndiceTabella, 1, Indice_punto_dati + 1, dvalue, mIndiceOggetto, 2)
       Next
@@ -235,7 +235,7 @@ Partial Module CalibrationGridHelper
     AppState.CalibrationGlobals.Calibrations(eIndiceTabella).LastDatoX_Grid(2) = ""
     '################################
 
-    CalibrationEditor.ApplicationModule.ContentArray.set_Vettore_colori(eIndiceTabella, 0, 0, ECTConst.COLORE_VALORI)
+    CalibrationEditor.ApplicationModule.ContentArray.Vettore_colori(eIndiceTabella, 0, 0) = ECTConst.COLORE_VALORI
 
     ' When only the chart is loaded, the pre-confirm memo and the toolbar state keep their
     ' previous values.
@@ -355,8 +355,8 @@ Partial Module CalibrationGridHelper
 
         ' Same as the value row: raw value stored twice, scaled value only shown, CInt overflow
         ' above 2147483647.
-        CalibrationEditor.ApplicationModule.ContentArray.set_Vettore_visualizzato(eIndiceTabella, 0, Indice_punto_dati + 1, CInt(addr))
-        CalibrationEditor.ApplicationModule.ContentArray.set_Vettore_default(eIndiceTabella, 0, Indice_punto_dati + 1, CInt(addr))
+        CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(eIndiceTabella, 0, Indice_punto_dati + 1) = CInt(addr)
+        CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(eIndiceTabella, 0, Indice_punto_dati + 1) = CInt(addr)
 
         SetCellDisplayValue(eIndiceTabella, 0, Indice_punto_dati + 1, dvalue, mIndiceOggetto, 3)
       Next
@@ -378,8 +378,8 @@ Partial Module CalibrationGridHelper
                .OGGETTI_ARRAY(mIndiceOggetto).riga(2),
             CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).BytesSingolaVar, CType(.OGGETTI_ARRAY(mIndiceOggetto), OggettoDescrittoreClass).Signed)
 
-        CalibrationEditor.ApplicationModule.ContentArray.set_Vettore_visualizzato(eIndiceTabella, 1, Indice_punto_dati + 1, CInt(addr))
-        CalibrationEditor.ApplicationModule.ContentArray.set_Vettore_default(eIndiceTabella, 1, Indice_punto_dati + 1, CInt(addr))
+        CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(eIndiceTabella, 1, Indice_punto_dati + 1) = CInt(addr)
+        CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(eIndiceTabella, 1, Indice_punto_dati + 1) = CInt(addr)
 
 
         SetCellDisplayValue(eIndiceTabella, 1, Indice_punto_dati + 1, dvalue, mIndiceOggetto, 2)
@@ -477,7 +477,7 @@ Partial Module CalibrationGridHelper
     AppState.CalibrationGlobals.Calibrations(eIndiceTabella).LastDatoX_Grid(2) = ""
     '################################
 
-    CalibrationEditor.ApplicationModule.ContentArray.set_Vettore_colori(eIndiceTabella, 0, 0, ECTConst.COLORE_VALORI)
+    CalibrationEditor.ApplicationModule.ContentArray.Vettore_colori(eIndiceTabella, 0, 0) = ECTConst.COLORE_VALORI
 
     ' Same rule as the read-only view: skipped when only the chart is loaded.
     If Not (pPasso2_solo_carica_chart) Then

@@ -1,0 +1,82 @@
+' The codes the editor's modules compare with under their own names: the table kinds of
+' CalibrationInfoType.TabelType (1 an ECU calibration page, 2 a calibration file), the
+' calibration kinds, the compare modes, the limit objects and the descriptor object types.
+
+Public Enum enmTableType As Integer
+    Calibration = 1
+    Table = 2
+End Enum
+
+Public Enum TableType As Integer
+    CALIBRATION_TABLE = 1
+    RAMDATA_TABLE = 2
+End Enum
+
+Public Enum TableTypes As Integer
+    ANALOGICO = 1
+    SPECIALE = 2
+End Enum
+
+Public Enum TabelType As Integer
+    EcuWellKnownBinary = 1
+    EcuReadedBinary = 2
+End Enum
+
+Public Enum TemplaType As Integer
+    NON_STATISTICA = 1
+    ELFVIP = 2
+End Enum
+
+Public Enum tipo_vettore As Integer
+    Sing = 1
+    mult = 2
+End Enum
+
+Public Enum TabCalibEnum As Integer
+    notabella0 = 0
+    statica2 = 2
+End Enum
+
+Public Enum CalibrationTypeEnum As Integer
+    EditorCalibration = 1
+End Enum
+
+''' <summary>How a window is compared with its compare window (Calibration.memberCompareMode).</summary>
+Public Enum ComparisonModes As Integer
+    COMPARE_OFF = 0
+    COMPARE_FACTORYNAME_CORR = 1
+    COMPARE_FACTORYNAME_BB = 2
+    COMPARE_DISPLAY_ID_VAL = 3
+    COMPARE_DISPLAY_ID_BB = 4
+    COMPARE_TS_VAL = 5
+    COMPARE_TS_BB = 6
+End Enum
+
+''' <summary>Where a device's addresses are resolved (SyneBex: 0 static table, 2 variable map).</summary>
+Public Enum LocationType As Integer
+    StaticTable = 0
+    EnterpriseTable = 2
+End Enum
+
+''' <summary>The limit objects of a calibration, by their descriptor type (Calibration.IndiceOggettoLim).</summary>
+Public Enum e_limit As Integer
+    limite_bordo_inf_cura_pz = TalvaLor.TypeNumber.IntegerLimit
+    minOfChart = TalvaLor.TypeNumber.Lowlimit
+    limite_bordo_sup_cura_pz = TalvaLor.TypeNumber.IntegerMAXLimit
+    MaxOfChart = TalvaLor.TypeNumber.HiLimit
+End Enum
+
+''' <summary>The descriptor object types the value editor treats apart.</summary>
+Public Enum eTipoOggetto As Integer
+    var_float = TalvaLor.TypeNumber.FloatValue
+    var_bordo_inf_non_visibile = TalvaLor.TypeNumber.Lowlimit
+    var_bordo_sup_non_visibile = TalvaLor.TypeNumber.HiLimit
+    Testo_fisso = TalvaLor.TypeNumber.AsciiValue
+    stringa_pw = TalvaLor.TypeNumber.AsciiTemp
+    var_float_not_txtlist = TalvaLor.TypeNumber.FloatIntValue
+    var_float_N_1_non_visibile = TalvaLor.TypeNumber.FloatCoeff
+    var_float_N_2_not_txtlist = 202
+    var_float_N_8_not_txtlist = 208
+    var_float_D_2_not_txtlist = 212
+    var_float_D_8_not_txtlist = 218
+End Enum
