@@ -14,6 +14,13 @@ Partial Public Class Calibration
         FactoryName = 0
         DisplayName = 1
         ASAPName = 2
+        ' The same fields under the names the calibration editor gives them (the display name is
+        ' the variable's name; ECSX and CDFX imports key on index 0, display identifier 1, name 2).
+        Name = 1
+        VarName = 1
+        Index_Field = 0
+        DisplayId_Field = 1
+        Name_Field = 2
     End Enum
 
     ''' <summary>

@@ -178,4 +178,27 @@ ByRef Massimo As Double)
 
         disposed = True
     End Sub
+    ' The four dimensional parameters of a limit object's rows under the names the calibration
+    ' editor's limit code gives them.
+    Public ReadOnly Property XD1 As Double
+        Get
+            Return ParaDes1
+        End Get
+    End Property
+    Public ReadOnly Property XD2 As Double
+        Get
+            Return ParaDes2
+        End Get
+    End Property
+    Public ReadOnly Property ZN1 As Double
+        Get
+            Return ParaDes3
+        End Get
+    End Property
+    Public ReadOnly Property ZN2 As Double
+        Get
+            Return ParaDes4
+        End Get
+    End Property
+
 End Class

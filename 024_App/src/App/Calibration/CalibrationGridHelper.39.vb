@@ -351,7 +351,7 @@ Namespace App.Calibration
 
                             ' The match ignores case, unlike the DbId test in
                             ' VerificaVisibilitaStream.
-                            If CalibrationGlobals.Calibrations(IdTabMdi).GRUPPI_ARRAY(NodoElemento.IND_GRUPPO).DbId.ToUpper = SectionString.ToUpper Then
+                            If CalibrationGlobals.Calibrations(IdTabMdi).GRUPPI_ARRAY(NodoElemento.IND_GRUPPO).ID_Db.ToUpper = SectionString.ToUpper Then
                                 Return NodoSub
                             End If
 
@@ -459,7 +459,7 @@ Namespace App.Calibration
                             ' GRUPPI_ARRAY is read from index 1 to num_gruppi. The DbId comparison
                             ' is case-sensitive. Any single visible group is enough to return
                             ' True.
-                            If CalibrationGlobals.Calibrations(IdTabMdi).GRUPPI_ARRAY(indgru).DbId = app_gruppo Then
+                            If CalibrationGlobals.Calibrations(IdTabMdi).GRUPPI_ARRAY(indgru).ID_Db = app_gruppo Then
                                 If CalibrationGlobals.Calibrations(IdTabMdi).GRUPPI_ARRAY(indgru).GroupISVisible Then
                                     Return True
                                 End If

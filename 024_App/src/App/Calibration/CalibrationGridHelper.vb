@@ -444,7 +444,7 @@ Partial Module CalibrationGridHelper
 
         suffix = ""
         addedCount = 0
-        groupDbId = AppState.CalibrationGlobals.Calibrations(calIndex).GRUPPI_ARRAY(groupIndex).DbId
+        groupDbId = AppState.CalibrationGlobals.Calibrations(calIndex).GRUPPI_ARRAY(groupIndex).ID_Db
         If groupDbId Is Nothing Then
             groupDbId = ""
         End If

@@ -217,7 +217,7 @@ Partial Module ComparisonHelpers
             Dim selectedIndex As Integer = CalibrationFormHelper.GetSelectedNodeIndex(CalibrationGlobals.CalibrationMenus(calibIndex))
             If selectedIndex > -1 Then
                 Dim groupIndex As Integer = CalibrationFormHelper.GetSelectedNodeIndex(CalibrationGlobals.CalibrationMenus(calibIndex))
-                Return Trim(CalibrationGlobals.Calibrations(calibIndex).GRUPPI_ARRAY(groupIndex).Name2(CalibrationGlobals.LanguageId + 1))
+                Return Trim(CalibrationGlobals.Calibrations(calibIndex).GRUPPI_ARRAY(groupIndex).nome(CalibrationGlobals.LanguageId + 1))
             Else
                 Return ""
             End If
@@ -313,7 +313,7 @@ Partial Module ComparisonHelpers
             ' form a tree, because a cycle would recurse without end.
             If CalibrationGlobals.Calibrations(calibIndex).GRUPPI_ARRAY(groupIndex).ChildrenIndexes IsNot Nothing Then
                 For Each childIndex As Integer In CalibrationGlobals.Calibrations(calibIndex).GRUPPI_ARRAY(groupIndex).ChildrenIndexes
-                    If ContainsGroupName(groupIds, calibIndex, CalibrationGlobals.Calibrations(calibIndex).GRUPPI_ARRAY(childIndex).DbId, childIndex) Then Return True
+                    If ContainsGroupName(groupIds, calibIndex, CalibrationGlobals.Calibrations(calibIndex).GRUPPI_ARRAY(childIndex).ID_Db, childIndex) Then Return True
                 Next
             End If
         End If

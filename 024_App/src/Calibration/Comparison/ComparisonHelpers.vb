@@ -42,9 +42,9 @@ Partial Module ComparisonHelpers
             Exit Function
         End If
 
-        caption = AppState.CalibrationGlobals.Calibrations(index_finestre).GRUPPI_ARRAY(Db_Index).Name2(AppState.CalibrationGlobals.LanguageId + 1)
+        caption = AppState.CalibrationGlobals.Calibrations(index_finestre).GRUPPI_ARRAY(Db_Index).nome(AppState.CalibrationGlobals.LanguageId + 1)
 
-        sel_value = AppState.CalibrationGlobals.Calibrations(index_finestre).GRUPPI_ARRAY(Db_Index).DbId
+        sel_value = AppState.CalibrationGlobals.Calibrations(index_finestre).GRUPPI_ARRAY(Db_Index).ID_Db
 
         num_of_items = AppState.CalibrationGlobals.Calibrations(index_finestre_calibrazione_da_confrontare).num_gruppi
 
@@ -54,7 +54,7 @@ Partial Module ComparisonHelpers
         ' every group of the other calibration.
         Do While sum <= num_of_items
 
-            If StrComp(sel_value, AppState.CalibrationGlobals.Calibrations(index_finestre_calibrazione_da_confrontare).GRUPPI_ARRAY(sum).DbId, CompareMethod.Text) = 0 Then
+            If StrComp(sel_value, AppState.CalibrationGlobals.Calibrations(index_finestre_calibrazione_da_confrontare).GRUPPI_ARRAY(sum).ID_Db, CompareMethod.Text) = 0 Then
 
                 index_gruppi = sum
                 Exit Do
