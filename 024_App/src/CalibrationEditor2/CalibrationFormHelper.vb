@@ -25,10 +25,10 @@ Partial Module CalibrationFormHelper
     Sub EnsureBp1Displayed(ByVal e As Integer, ByVal m As Integer)
 
         'Check if the item is displayed, if not set the first index to be displayed
-        If (Not (AppState.CalibrationGlobals.CalibrationMenus.Item(e).Grid_Filter.GetBp1IsDisplayed(m))) Then
+        If (Not (AppState.CalibrationGlobals.CalibrationMenus(e).Grid_Filter.GetBp1IsDisplayed(m))) Then
 
             'Check which is the current first displayed index
-            If (m > AppState.CalibrationGlobals.CalibrationMenus.Item(e).Grid_Filter.GetFirstDisplayedBp1) Then
+            If (m > AppState.CalibrationGlobals.CalibrationMenus(e).Grid_Filter.GetFirstDisplayedBp1) Then
 
                 'If it is below the current first displayed index then increment/display the next item
                 Dim ParaSafetyValue As Integer = 0
@@ -36,13 +36,13 @@ Partial Module CalibrationFormHelper
                 ' shows or after 100 passes. If m is further than that, it returns with m still
                 ' hidden and raises no error.
                 Do
-                    AppState.CalibrationGlobals.CalibrationMenus.Item(e).Grid_Filter.SetFirstDisplayedBp1(AppState.CalibrationGlobals.CalibrationMenus.Item(e).Grid_Filter.GetFirstDisplayedBp1 + 1)
+                    AppState.CalibrationGlobals.CalibrationMenus(e).Grid_Filter.SetFirstDisplayedBp1(AppState.CalibrationGlobals.CalibrationMenus(e).Grid_Filter.GetFirstDisplayedBp1 + 1)
                     ParaSafetyValue = ParaSafetyValue + 1
-                Loop Until AppState.CalibrationGlobals.CalibrationMenus.Item(e).Grid_Filter.GetBp1IsDisplayed(m) Or ParaSafetyValue >= 100
+                Loop Until AppState.CalibrationGlobals.CalibrationMenus(e).Grid_Filter.GetBp1IsDisplayed(m) Or ParaSafetyValue >= 100
             Else
                 ' When m is at or above the first row, m becomes the first row directly, so no
                 ' stepping is needed.
-                AppState.CalibrationGlobals.CalibrationMenus.Item(e).Grid_Filter.SetFirstDisplayedBp1(m)
+                AppState.CalibrationGlobals.CalibrationMenus(e).Grid_Filter.SetFirstDisplayedBp1(m)
             End If
         End If
 
@@ -50,20 +50,20 @@ Partial Module CalibrationFormHelper
     Sub EnsureBp2Displayed(ByVal e As Integer, ByVal m As Integer)
 
         'Check if the item is displayed, if not set the first index to be displayed
-        If (Not (AppState.CalibrationGlobals.CalibrationMenus.Item(e).Grid_Filter.GetBp2IsDisplayed(m))) Then
+        If (Not (AppState.CalibrationGlobals.CalibrationMenus(e).Grid_Filter.GetBp2IsDisplayed(m))) Then
 
             'Check which is the current first displayed index
-            If (m > AppState.CalibrationGlobals.CalibrationMenus.Item(e).Grid_Filter.GetFirstDisplayedBp2) Then
+            If (m > AppState.CalibrationGlobals.CalibrationMenus(e).Grid_Filter.GetFirstDisplayedBp2) Then
 
                 'If it is below the current first displayed index then increment/display the next item
                 Dim ParaSafetyValue As Integer = 0
                 ' Same 100-step cap as the Bp1 loop.
                 Do
-                    AppState.CalibrationGlobals.CalibrationMenus.Item(e).Grid_Filter.SetFirstDisplayedBp2(AppState.CalibrationGlobals.CalibrationMenus.Item(e).Grid_Filter.GetFirstDisplayedBp2 + 1)
+                    AppState.CalibrationGlobals.CalibrationMenus(e).Grid_Filter.SetFirstDisplayedBp2(AppState.CalibrationGlobals.CalibrationMenus(e).Grid_Filter.GetFirstDisplayedBp2 + 1)
                     ParaSafetyValue = ParaSafetyValue + 1
-                Loop Until AppState.CalibrationGlobals.CalibrationMenus.Item(e).Grid_Filter.GetBp2IsDisplayed(m) Or ParaSafetyValue >= 100
+                Loop Until AppState.CalibrationGlobals.CalibrationMenus(e).Grid_Filter.GetBp2IsDisplayed(m) Or ParaSafetyValue >= 100
             Else
-                AppState.CalibrationGlobals.CalibrationMenus.Item(e).Grid_Filter.SetFirstDisplayedBp2(m)
+                AppState.CalibrationGlobals.CalibrationMenus(e).Grid_Filter.SetFirstDisplayedBp2(m)
             End If
         End If
 

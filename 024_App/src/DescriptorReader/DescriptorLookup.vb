@@ -31,6 +31,8 @@ Module DescriptorLookup
         Public ObjectIndex As Integer
         Public GroupIndex As Integer
         Public Index As Integer
+        ''' <summary>The colour the node's row was last given (compare marks).</summary>
+        Public BackColor As Color
         Public Property NodeKind As NodeKind
             Get
                 Return Kind
@@ -50,6 +52,21 @@ Module DescriptorLookup
             End Get
         End Property
         Public ReadOnly Property ManagementIndex As Integer
+            Get
+                Return ObjectIndex
+            End Get
+        End Property
+        Public ReadOnly Property NodeType As NodeKind
+            Get
+                Return Kind
+            End Get
+        End Property
+        Public ReadOnly Property RowId As Integer
+            Get
+                Return ObjectIndex
+            End Get
+        End Property
+        Public ReadOnly Property DeviceID As Integer
             Get
                 Return ObjectIndex
             End Get

@@ -229,9 +229,9 @@ Partial Module CalibrationGridHelper
 
 
         ' VB Or and And evaluate both sides, so StoElfNameValidoRigido runs even when TabelType is
-        ' 0, and CanaliAnimazioni.Item(1) must exist. TabelType 0 always enables animation.
+        ' 0, and CanaliAnimazioni(1) must exist. TabelType 0 always enables animation.
         ' TabelType 1 enables it only when both axis names are found.
-        If CalibrationGlobals.Calibrations(ArrayIndex).BasicCalibrationInfo.TabelType = 0 Or (CalibrationGlobals.Calibrations(ArrayIndex).BasicCalibrationInfo.TabelType = 1 And CalibrationGlobals.Calibrations(ArrayIndex).ECTCommObj.StoElfNameValidoRigido(CalibrationGlobals.Calibrations(ArrayIndex).CanaliAnimazioni.Item(1).DbMisBasePuro_get(), AssVertName) And CalibrationGlobals.Calibrations(ArrayIndex).ECTCommObj.StoElfNameValidoRigido(CalibrationGlobals.Calibrations(ArrayIndex).CanaliAnimazioni.Item(1).DbMisBasePuro_get(), AssOrizzName)) Then
+        If CalibrationGlobals.Calibrations(ArrayIndex).BasicCalibrationInfo.TabelType = 0 Or (CalibrationGlobals.Calibrations(ArrayIndex).BasicCalibrationInfo.TabelType = 1 And CalibrationGlobals.Calibrations(ArrayIndex).ECTCommObj.StoElfNameValidoRigido(CalibrationGlobals.Calibrations(ArrayIndex).CanaliAnimazioni(1).DbMisBasePuro_get(), AssVertName) And CalibrationGlobals.Calibrations(ArrayIndex).ECTCommObj.StoElfNameValidoRigido(CalibrationGlobals.Calibrations(ArrayIndex).CanaliAnimazioni(1).DbMisBasePuro_get(), AssOrizzName)) Then
             'provengo da os oppure
             'nel caso di provenienza da elf.permette di far funzionare l'animazione solo se nel database esistono i nomi dei parametri assiale asse
             CalibrationGlobals.Calibrations(ArrayIndex).OGGETTI_ARRAY(IndiceOggetto).riga(3) = MyTab1asse.riga(3)
@@ -257,8 +257,8 @@ Partial Module CalibrationGridHelper
         CalibrationGlobals.Calibrations(ArrayIndex).LastBp1_trovato = 0
 
 
-        CalibrationGlobals.Calibrations(ArrayIndex).CanaliAnimazioni.Item(1).VarAddressAndSize.VarSource.Initialize()
-        CalibrationGlobals.Calibrations(ArrayIndex).CanaliAnimazioni.Item(2).VarAddressAndSize.VarSource.Initialize()
+        CalibrationGlobals.Calibrations(ArrayIndex).CanaliAnimazioni(1).VarAddressAndSize.VarSource.Initialize()
+        CalibrationGlobals.Calibrations(ArrayIndex).CanaliAnimazioni(2).VarAddressAndSize.VarSource.Initialize()
 
 
         UpdateChartVisibility(ArrayIndex, IndiceOggetto)

@@ -46,7 +46,7 @@ Partial Module CalibrationGridHelper
         '5) Visualizzo tutti i lock di controllo per andare poi a visualizzare i LABEL corrispondenti
         SetBreakpointCount(deviceId,
                          CType(riga, OggettoDescrittoreClass).Bp2Count, CType(riga, OggettoDescrittoreClass).Bp1Count,
-                         CType(riga.riga.Item(2), RigaClass).Format
+                         CType(riga.riga(2), RigaClass).Format
                          )
 
         '5A) Visualizzo i switch button se necessario
@@ -88,7 +88,7 @@ Partial Module CalibrationGridHelper
             End If
             ' Each part has its own descriptor: Item(1) the 3D reference, Item(3) the line
             ' breakpoints, Item(4) the column breakpoints, Item(2) the values.
-            valore = ConvertRawValue(buffer_to_read, riga.riga.Item(1), CType(riga, OggettoDescrittoreClass).BytesSingolaVar, CType(riga, OggettoDescrittoreClass).Signed)
+            valore = ConvertRawValue(buffer_to_read, riga.riga(1), CType(riga, OggettoDescrittoreClass).BytesSingolaVar, CType(riga, OggettoDescrittoreClass).Signed)
 
             'Setto il top del grid_filter
             CalibrationGlobals.CalibrationMenus(deviceId).Grid_Filter.Top = TwipsToPixelsY(CalibrationGlobals.CalibrationMenus(deviceId), CalibrationGlobals.Calibrations(deviceId).GPaneltop)
@@ -125,7 +125,7 @@ Partial Module CalibrationGridHelper
                                    visualizza_aree_riscalatura_flag) Then
 
             End If
-            valore = ConvertRawValue(buffer_to_read, riga.riga.Item(3), CType(riga, OggettoDescrittoreClass).BytesSingolaVar, CType(riga, OggettoDescrittoreClass).Signed)
+            valore = ConvertRawValue(buffer_to_read, riga.riga(3), CType(riga, OggettoDescrittoreClass).BytesSingolaVar, CType(riga, OggettoDescrittoreClass).Signed)
 
             'Aggiorno il vettore array locale
             CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(deviceId, 0, i + 1) = CInt(buffer_to_read)
@@ -150,7 +150,7 @@ Partial Module CalibrationGridHelper
                                    visualizza_aree_riscalatura_flag) Then
 
             End If
-            valore = ConvertRawValue(buffer_to_read, riga.riga.Item(4), CType(riga, OggettoDescrittoreClass).BytesSingolaVar, CType(riga, OggettoDescrittoreClass).Signed)
+            valore = ConvertRawValue(buffer_to_read, riga.riga(4), CType(riga, OggettoDescrittoreClass).BytesSingolaVar, CType(riga, OggettoDescrittoreClass).Signed)
 
             'Aggiorno il vettore array locale
             CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(deviceId, i + 1, 0) = CInt(buffer_to_read)
@@ -182,7 +182,7 @@ Partial Module CalibrationGridHelper
                                        visualizza_aree_riscalatura_flag) Then
 
                 End If
-                valore = ConvertRawValue(buffer_to_read, riga.riga.Item(2), CType(riga, OggettoDescrittoreClass).BytesSingolaVar, CType(riga, OggettoDescrittoreClass).Signed)
+                valore = ConvertRawValue(buffer_to_read, riga.riga(2), CType(riga, OggettoDescrittoreClass).BytesSingolaVar, CType(riga, OggettoDescrittoreClass).Signed)
 
                 'Aggiorno il vettore array locale
                 CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(deviceId, i, j) = CInt(buffer_to_read)
@@ -200,9 +200,9 @@ Partial Module CalibrationGridHelper
         ' ProtonicReversal was set at the start from ColumnCount = 1. It decides whether the
         ' corner label reads line \ column or column \ line.
         If CalibrationGlobals.CalibrationMenus(deviceId).Grid_Filter.ProtonicReversal = True Then
-            qstring = " " & Trim(CType(riga.riga.Item(3), RigaClass).VarName) & " \ " & Trim(CType(riga.riga.Item(4), RigaClass).VarName) & " "
+            qstring = " " & Trim(CType(riga.riga(3), RigaClass).VarName) & " \ " & Trim(CType(riga.riga(4), RigaClass).VarName) & " "
         Else
-            qstring = " " & Trim(CType(riga.riga.Item(4), RigaClass).VarName) & " \ " & Trim(CType(riga.riga.Item(3), RigaClass).VarName) & " "
+            qstring = " " & Trim(CType(riga.riga(4), RigaClass).VarName) & " \ " & Trim(CType(riga.riga(3), RigaClass).VarName) & " "
         End If
         CalibrationGlobals.CalibrationMenus(deviceId).Grid_Filter.SetCelltext(0, 0, qstring, "")
 

@@ -94,7 +94,7 @@ Partial Module ComparisonHelpers
 
             ' The item must be an OggettoDescrittoreClass or DirectCast throws; only 3D objects
             ' are coloured.
-            With DirectCast(AppState.CalibrationGlobals.Calibrations(i_Grafico).OGGETTI_ARRAY.Item(object_index), CalneZa.OggettoDescrittoreClass)
+            With DirectCast(AppState.CalibrationGlobals.Calibrations(i_Grafico).OGGETTI_ARRAY(object_index), CalneZa.OggettoDescrittoreClass)
                 If .ThreeD_type Then
                     If (i_Compare > -1 And AppState.CalibrationGlobals.Calibrations(i_Grafico).memberCompareMode <> ComparisonModes.COMPARE_OFF) Then 'controllo cmq che ci sia una relazione di confronto oppure setto default
 
@@ -114,7 +114,7 @@ Partial Module ComparisonHelpers
                         Dim stringa_tab1 As String = "" 'stringa convertita da hex a tabellare
                         Dim stringa_tab2 As String = "" 'stringa convertita da hex a tabellare
 
-                        Dim obj_ricerca As OggettoDescrittoreClass = AppState.CalibrationGlobals.Calibrations(i_Grafico).OGGETTI_ARRAY.Item(object_index)
+                        Dim obj_ricerca As OggettoDescrittoreClass = AppState.CalibrationGlobals.Calibrations(i_Grafico).OGGETTI_ARRAY(object_index)
 
 
                         If (AppState.CalibrationGlobals.Calibrations(i_Grafico).memberCompareMode = ComparisonModes.COMPARE_TS_BB) Then
@@ -133,7 +133,7 @@ Partial Module ComparisonHelpers
 
                         Else
 
-                            b1 = App.Calibration.CalibrationGridHelper.ReadSocket(i_Grafico, AppState.CalibrationGlobals.Calibrations(i_Grafico).OGGETTI_ARRAY.Item(object_index), byte_array, .byte_inizio.QByte)
+                            b1 = App.Calibration.CalibrationGridHelper.ReadSocket(i_Grafico, AppState.CalibrationGlobals.Calibrations(i_Grafico).OGGETTI_ARRAY(object_index), byte_array, .byte_inizio.QByte)
                             ' The first value is converted before the second read reuses
                             ' byte_array, so the buffer can be shared.
                             hex_val = CalcolavaloreDaArray(byte_array)
@@ -144,11 +144,11 @@ Partial Module ComparisonHelpers
                             ' The compare table is read at its own start byte and scaled with its
                             ' own row 1 settings, so both tables must hold an object at the same
                             ' object_index, but its layout may differ between them.
-                            b2 = App.Calibration.CalibrationGridHelper.ReadSocket(i_Compare, AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY.Item(object_index), byte_array, _
-                             DirectCast(AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY.Item(object_index), OggettoDescrittoreClass).byte_inizio.QByte)
+                            b2 = App.Calibration.CalibrationGridHelper.ReadSocket(i_Compare, AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY(object_index), byte_array, _
+                             DirectCast(AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY(object_index), OggettoDescrittoreClass).byte_inizio.QByte)
                             hex_val1 = CalcolavaloreDaArray(byte_array)
-                            cnv2 = AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY.Item(object_index).riga(1).Scaling.Bintoing_X(hex_val1, CType(DirectCast(AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY.Item(object_index), OggettoDescrittoreClass).BytesSingolaVar, Integer), DirectCast(AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY.Item(object_index), OggettoDescrittoreClass).Signed)
-                            Dim fmt1 As String = CType(AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY.Item(object_index).riga(1), RigaClass).Format
+                            cnv2 = AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY(object_index).riga(1).Scaling.Bintoing_X(hex_val1, CType(DirectCast(AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY(object_index), OggettoDescrittoreClass).BytesSingolaVar, Integer), DirectCast(AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY(object_index), OggettoDescrittoreClass).Signed)
+                            Dim fmt1 As String = CType(AppState.CalibrationGlobals.Calibrations(i_Compare).OGGETTI_ARRAY(object_index).riga(1), RigaClass).Format
                             stringa_tab2 = FORMATTA_VALORE(cnv2, fmt1)
 
                         End If
