@@ -27,6 +27,7 @@ Public Module ECTConst
     Public Const filtroAltreCalibrazioniSxx_Open As String = "|S-record calibration file (*.S19;*.S28;*.S37;*.SX)|*.S19;*.S28;*.S37;*.SX"
     Public Const filtroAltreCalibrazioniSxx_Save As String = "|S-record calibration file (*.S37)|*.S37"
     Public Const filtroAltreCalibrazioniSxx_Save1 As String = "|S-record calibration file (*.S19)|*.S19"
+    Public Const filtroAltreCalibrazioniSxx_Save2 As String = "|S-record calibration file (*.S28)|*.S28"
     Public Const filtroCSV As String = "CSV file (*.CSV)|*.CSV"
 
     ''' <summary>

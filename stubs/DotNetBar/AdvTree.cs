@@ -63,6 +63,8 @@ namespace DevComponents.AdvTree
         public DevComponents.DotNetBar.ElementStyle StyleMouseOver { get; set; }
         public Node Parent { get; internal set; }
         public override string ToString() { return text; }
+            /// <summary>Where the cell is drawn: the first cell is its node's text.</summary>
+        public Rectangle Bounds { get { return Parent != null ? Parent.Bounds : Rectangle.Empty; } }
     }
 
     public class CellCollection : Collection<Cell>
@@ -167,6 +169,8 @@ namespace DevComponents.AdvTree
             }
         }
         public override string ToString() { return Text; }
+            /// <summary>Where the node is drawn in its tree.</summary>
+        public Rectangle Bounds { get { return View.Bounds; } }
     }
 
     public enum eTreeAction { Code, Mouse, Keyboard }

@@ -472,7 +472,7 @@ Namespace PrintSetup
                 End If
                 vvt = oo.GroupIndex 'NON-NLS
                 ' Name2 is indexed at LanguageId + 1.
-                al = AppState.CalibrationGlobals.Calibrations(i).GRUPPI_ARRAY(vvt).Name2(AppState.CalibrationGlobals.LanguageId + 1)
+                al = AppState.CalibrationGlobals.Calibrations(i).GRUPPI_ARRAY(vvt).nome(AppState.CalibrationGlobals.LanguageId + 1)
                 Dim newItem = New ComboItem
                 newItem.SetCaption(al)
                 newItem.ItemData = vvt
@@ -487,7 +487,7 @@ Namespace PrintSetup
                 Dim groupname As String
 
                 groupid = CalibrationEditor2.CalibrationFormHelper.GetSelectedNodeIndex(AppState.CalibrationGlobals.CalibrationMenus(i))
-                groupname = AppState.CalibrationGlobals.Calibrations(i).GRUPPI_ARRAY(groupid).Name2(AppState.CalibrationGlobals.LanguageId + 1)
+                groupname = AppState.CalibrationGlobals.Calibrations(i).GRUPPI_ARRAY(groupid).nome(AppState.CalibrationGlobals.LanguageId + 1)
                 For j = 0 To gruppi.Items.Count - 1
                     If gruppi.Items(j).ToString() = groupname Then
                         gruppi.SelectedIndex = j

@@ -59,7 +59,7 @@ Partial Module CalibrationGridHelper
         Dim InsiemeEditabili() As DataRow
         Dim InsiemeExportabili() As DataRow
 
-        If AppState.CalibrationGlobals.Calibrations(indiceFinestra).CalibBRISATIXDevicesXMLClassObj.MyReadXML_device_MACRO(AppForms.AppRoot.MainForms.MainWindow, CalibrationEditor.ApplicationModule.RemoteDeviceManagement, CalibrationEditor.ApplicationModule.CurrentAlterDevice, _dataset, curr_full_path_devicename, avc, 0, XML_editable, XML_download, checksum_alto, checksum_basso, Not CalibrationEditor.ApplicationModule.IsDirty, encrypted, PP, False) Then
+        If AppState.CalibrationGlobals.Calibrations(indiceFinestra).CalibECTDevicesXMLClassObj.MyReadXML_device_MACRO(AppForms.AppRoot.MainForms.MainWindow, CalibrationEditor.ApplicationModule.RemoteDeviceManagement, CalibrationEditor.ApplicationModule.CurrentAlterDevice, _dataset, curr_full_path_devicename, avc, 0, XML_editable, XML_download, checksum_alto, checksum_basso, Not CalibrationEditor.ApplicationModule.IsDirty, encrypted, PP, False) Then
 
 
             If CalibrationFiles.CalibrationLoader.IsVersionCompatible(_dataset, False) Then
@@ -89,7 +89,7 @@ Partial Module CalibrationGridHelper
                 AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.Devicename = Parola_per_classe_Utility_passata_a_componente
                 ' The encryption flags are read again for the device path after name resolution,
                 ' replacing the values stored just above.
-                AppState.CalibrationGlobals.Calibrations(indiceFinestra).CalibBRISATIXDevicesXMLClassObj.GetDeviceIsEncrypted(AppState.CalibrationGlobals.Calibrations(indiceFinestra).Device_selezionato_fullPathDeviceName, encrypted, PP)
+                AppState.CalibrationGlobals.Calibrations(indiceFinestra).CalibECTDevicesXMLClassObj.GetDeviceIsEncrypted(AppState.CalibrationGlobals.Calibrations(indiceFinestra).Device_selezionato_fullPathDeviceName, encrypted, PP)
                 AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.CurrentDeviceIsEncrypted = encrypted
                 AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.CurrentDeviceIsPP = PP
 
@@ -127,7 +127,7 @@ Partial Module CalibrationGridHelper
                 ReDim InsiemeExportabili(-1)
 
 
-                AppState.CalibrationGlobals.Calibrations(indiceFinestra).CalibBRISATIXDevicesXMLClassObj.RicavaInsiemi_download_upload_editable_exportable(InsiemeCalibrazioni, 1, InsiemeDownload, InsiemeUpload, InsiemeEditabili, InsiemeExportabili)
+                AppState.CalibrationGlobals.Calibrations(indiceFinestra).CalibECTDevicesXMLClassObj.RicavaInsiemi_download_upload_editable_exportable(InsiemeCalibrazioni, 1, InsiemeDownload, InsiemeUpload, InsiemeEditabili, InsiemeExportabili)
 
                 ' These settings come from the first editable table. They are overwritten below
                 ' with those of the selected table, once the index has been checked.

@@ -36,15 +36,15 @@ Partial Module ComparisonHelpers
         ' order, only at the end of the allowed branch.
         If CalibrationGlobals.Calibrations(chartSaveTo).BasicCalibrationInfo.TabelType = 1 Then
             accesso_consentito = False
-            If CalibrationGlobals.Calibrations(chartSaveTo).PelveDex.SCO_Client_LockForMe() = 1 Then
-                CalibrationGlobals.Calibrations(chartSaveTo).PelveDex.SCO_EnWren()
+            If CalibrationGlobals.Calibrations(chartSaveTo).ECTCommObj.SCO_Client_LockForMe() = 1 Then
+                CalibrationGlobals.Calibrations(chartSaveTo).ECTCommObj.SCO_EnWren()
                 If App.Calibration2.CalibrationAccess.VerifyPasswordAndOpenMapping(chartSaveTo, CalibrationGlobals.Calibrations(chartSaveTo).BasicCalibrationInfo.Devicename, CalibrationGlobals.Calibrations(chartSaveTo).BasicCalibrationInfo.Calibration1BasedIndex, CalibrationGlobals.Calibrations(chartSaveTo).BasicCalibrationInfo.ContenutoCampoPerAperturaMappa, CalibrationGlobals.Calibrations(chartSaveTo).BasicCalibrationInfo.IndirizzoAssolutoWwTabSelezionata, password_checked, False) Then accesso_consentito = True
             End If
         End If
         If accesso_consentito Then
             Dim resync_needed As Boolean = False
             Dim IndipendeteList As Dictionary(Of String, CalibrationValueStructureAndContent) = Nothing
-            Dim JalvaNo_SharedObjValue As DorroLio.EvmeLor = CalibrationGlobals.Calibrations(chart_to_be_noticed).CalibJalvaNoObj
+            Dim JalvaNo_SharedObjValue As DorroLio.EvmeLor = CalibrationGlobals.Calibrations(chart_to_be_noticed).CalibECTDevicesXMLClassObj
             Dim RemoteDeviceManagementInterface_ObjectValue As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface = ApplicationModule.RemoteDeviceManagement
             Dim RemoteDeviceManagementTableEnum_ObjectValue As DorroLio.EvmeLor.AlterDeviceEnum = ApplicationModule.CurrentAlterDevice
             Dim ChartList_chart_to_be_noticed_DEVICE_selezionato_fullPathDeviceNameValue As String = CalibrationGlobals.Calibrations(chart_to_be_noticed).Device_selezionato_fullPathDeviceName
@@ -141,7 +141,7 @@ Partial Module ComparisonHelpers
             ' pass then matches its objects against the reloaded descriptors, not the ones in
             ' place before the first-pass writes.
             If resync_needed Then
-                Dim JalvaNo_SharedObjValueDest As DorroLio.EvmeLor = CalibrationGlobals.Calibrations(chartSaveTo).CalibJalvaNoObj
+                Dim JalvaNo_SharedObjValueDest As DorroLio.EvmeLor = CalibrationGlobals.Calibrations(chartSaveTo).CalibECTDevicesXMLClassObj
                 Dim RemoteDeviceManagementInterface_ObjectValueDest As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface = ApplicationModule.RemoteDeviceManagement
                 Dim RemoteDeviceManagementTableEnum_ObjectValueDest As DorroLio.EvmeLor.AlterDeviceEnum = ApplicationModule.CurrentAlterDevice
                 Dim ChartList_chartSaveTo_DEVICE_selezionato_fullPathDeviceNameValue As String = CalibrationGlobals.Calibrations(chartSaveTo).Device_selezionato_fullPathDeviceName
@@ -230,8 +230,8 @@ Partial Module ComparisonHelpers
                     CalibrationGridHelper.SendCalibrationMessage(chartSaveTo, CUInt(CalibrationGlobals.Calibrations(chartSaveTo).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue()), CalibrationGlobals.Calibrations(chartSaveTo).BasicCalibrationInfo.num_bytes_tabella_reali)
                 End If
 
-                CalibrationGlobals.Calibrations(chartSaveTo).PelveDex.SCO_DisWren()
-                CalibrationGlobals.Calibrations(chartSaveTo).PelveDex.SCO_Client_UnLockForMe()
+                CalibrationGlobals.Calibrations(chartSaveTo).ECTCommObj.SCO_DisWren()
+                CalibrationGlobals.Calibrations(chartSaveTo).ECTCommObj.SCO_Client_UnLockForMe()
             End If
             Dim cc As Integer = CalibrationGlobals.Calibrations(chartSaveTo).currentGroup
             ' The grid table is reloaded only after first-pass changes.
@@ -336,7 +336,7 @@ Partial Module ComparisonHelpers
                 If first_different > 0 Then
                     Dim abs_byte_to_be_saved As Integer = first_different - 1
                     Dim n_bytes_to_be_saved As Integer = (last_different - first_different + 1)
-                    Dim mancfile As New Programming(ApplicationModule.SettingsDataSet, ApplicationModule.CalibrationDataSet, CalibrationGlobals.LanguageCode, CalibrationGlobals.Calibrations(chartDestinationAssignedIndexValue).PelveDex, CalibrationGlobals.Calibrations(chartDestinationAssignedIndexValue).CalibJalvaNoObj, ApplicationModule.RemoteDeviceManagement)
+                    Dim mancfile As New Programming(ApplicationModule.SettingsDataSet, ApplicationModule.CalibrationDataSet, CalibrationGlobals.LanguageCode, CalibrationGlobals.Calibrations(chartDestinationAssignedIndexValue).ECTCommObj, CalibrationGlobals.Calibrations(chartDestinationAssignedIndexValue).CalibECTDevicesXMLClassObj, ApplicationModule.RemoteDeviceManagement)
                     Dim original_len As Integer = FileCopyStepChangedBufferValue.Length
 
                     ' One change buffer is shared by every object in a synchronization. It grows
