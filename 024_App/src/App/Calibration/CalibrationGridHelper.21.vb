@@ -95,7 +95,7 @@ Partial Module CalibrationGridHelper
       ' not read.
       .GiaLetto = True
     End With
-    RiempieInformazioniSuTabellaSelezionata(key_gruppo, False)
+    PlaceholderHookB(key_gruppo, False)
 
 
     ' azzera eventuale messaggio sugli assemblies condivisi e mette 1 in prima posizione
@@ -270,7 +270,7 @@ Partial Module CalibrationGridHelper
       ' stays marked as not read.
       .GiaLetto = True
     End With
-    RiempieInformazioniSuTabellaSelezionata(key_gruppo, False)
+    PlaceholderHookB(key_gruppo, False)
 
 
     ' azzera eventuale messaggio sugli assemblies condivisi e mette 1 in prima posizione

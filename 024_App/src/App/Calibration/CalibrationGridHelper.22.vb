@@ -142,7 +142,7 @@ Partial Module CalibrationGridHelper
 		' This clears only the local reference. Later lines go through OGGETTI_ARRAY(k) directly.
 		LibDesc = Nothing
 
-		Call SetVectorEditMode(Devi, False)
+		Call PlaceholderHookB(Devi, False)
 		If Not IsVectorFlagSet(Devi) Then Call SetLayoutMode(Devi, True)
 
 		Call UpdateChartVisibility(Devi, k)

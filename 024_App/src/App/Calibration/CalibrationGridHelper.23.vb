@@ -144,7 +144,7 @@ Namespace App.Calibration
       'evita errori
       myOggetto = Nothing
 
-      SetGridForBasicCalib(e, False)
+      PlaceholderHookB(e, False)
 
 
       If IsVectorFlagSet(e) = False Then SetLayoutMode(e, True)

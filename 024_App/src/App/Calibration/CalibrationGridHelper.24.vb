@@ -161,7 +161,7 @@ Partial Module CalibrationGridHelper
         ' OGGETTI_ARRAY(idx_oggetto).
         oggetto_locale = Nothing
 
-        UpdateGridVector(idx_campo, False)
+        PlaceholderHookB(idx_campo, False)
 
         If Not IsVectorFlagSet(idx_campo) Then
             SetLayoutMode(idx_campo, True)
@@ -407,7 +407,7 @@ Partial Module CalibrationGridHelper
         CType(oggetto_locale, OggettoDescrittoreClass).GiaLetto = True
         oggetto_locale = Nothing
 
-        UpdateGridVector(idx_campo, False)
+        PlaceholderHookB(idx_campo, False)
 
         If Not IsVectorFlagSet(idx_campo) Then
             SetLayoutMode(idx_campo, True)

@@ -154,7 +154,7 @@ Namespace App.Calibration
             ' The object is marked as read once both rows are filled.
             DirectCast(descriptor, OggettoDescrittoreClass).GiaLetto = True
             descriptor = Nothing
-            SetGridEditing(calIndex, False)
+            PlaceholderHookB(calIndex, False)
             If Not IsVectorFlagSet(calIndex) Then SetLayoutMode(calIndex, True)
             UpdateGroupBoxText(calIndex, objIndex)
             AppState.CalibrationGlobals.CalibrationMenus(calIndex).InfoAssiCondivisi.Text = ""

@@ -216,7 +216,7 @@ Partial Module CalibrationGridHelper
         oggetto_principale = Nothing 'release
 
 
-        SetSequentialUnitMode(Indice, False)
+        PlaceholderHookB(Indice, False)
         If Not (IsVectorFlagSet(Indice)) Then
             SetLayoutMode(Indice, True)
         End If

@@ -165,7 +165,7 @@ Namespace App.Calibration
                 .GiaLetto = True
             End With
 
-            Define_Readonly(i, False)
+            PlaceholderHookB(i, False)
 
             If Not IsVectorFlagSet(i) Then
                 SetLayoutMode(i, True)

@@ -192,7 +192,7 @@ Partial Module CalibrationGridHelper
 
             tempo = Nothing
 
-            SetGridSuspended(OggettoIndex, False)
+            PlaceholderHookB(OggettoIndex, False)
 
             If IsVectorFlagSet(OggettoIndex) = False Then
                 SetLayoutMode(OggettoIndex, True)

@@ -180,7 +180,7 @@ Partial Module CalibrationGridHelper
 
         ogg = Nothing
 
-        DrawNewObjectCover(NumFinestra, False)
+        PlaceholderHookB(NumFinestra, False)
 
         ' Layout mode is switched only when the vector flag is not set.
         If Not IsVectorFlagSet(NumFinestra) Then SetLayoutMode(NumFinestra, True)

@@ -207,7 +207,7 @@ Partial Module CalibrationGridHelper
         ' This clears only the local reference. The descriptor in OGGETTI_ARRAY(m) is unchanged
         ' and is read again below.
         objDesc = Nothing
-        SetEditState(e, False)
+        PlaceholderHookB(e, False)
         If IsVectorFlagSet(e) = False Then
             SetLayoutMode(e, True)
         End If

@@ -139,7 +139,7 @@ Partial Module CalibrationGridHelper
         v_userCalClass2 = Nothing
 
         '-------------------------------------------------
-        enableDelegateGridCellValueChanged(i_cal, False)
+        PlaceholderHookB(i_cal, False)
         ' Layout mode is changed only when the vector flag is not set.
         If Not IsVectorFlagSet(i_cal) Then
             SetLayoutMode(i_cal, True)

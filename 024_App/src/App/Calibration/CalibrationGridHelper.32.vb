@@ -188,7 +188,7 @@ Partial Module CalibrationGridHelper
         MyTab = Nothing
 
 
-        Aggiorna_rif_grid_struttura_vettoreArrayIndex(ArrayIndex, False)
+        PlaceholderHookB(ArrayIndex, False)
 
         If Not IsVectorFlagSet(ArrayIndex) Then SetLayoutMode(ArrayIndex, True)
         UpdateChartVisibility(ArrayIndex, IndiceOggetto)

@@ -138,7 +138,7 @@ Partial Module CalibrationGridHelper
         AppState.CalibrationGlobals.Calibrations(VettoreFinestraIndex).OGGETTI_ARRAY(IndexArray).GiaLetto = True
 
 
-        RefreshVectorGrid(VettoreFinestraIndex, False)
+        PlaceholderHookB(VettoreFinestraIndex, False)
 
         If IsVectorFlagSet(VettoreFinestraIndex) = False Then
             AppState.CalibrationGlobals.CalibrationMenus(VettoreFinestraIndex).Grid_Filter.SetFirstDisplayedBp2(1)

@@ -230,7 +230,7 @@ Partial Module CalibrationGridHelper
         ' directly.
         riga = Nothing
 
-        ObjectActivator(deviceId, False)
+        PlaceholderHookB(deviceId, False)
 
         If IsVectorFlagSet(deviceId) = False Then
 

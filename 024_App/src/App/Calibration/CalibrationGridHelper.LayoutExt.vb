@@ -162,7 +162,7 @@ Partial Module CalibrationGridHelper
 
     End With
 
-    ResetMovingCellItalic(eIndiceTabella, False)
+    PlaceholderHookB(eIndiceTabella, False)
 
     If Not (IsVectorFlagSet(eIndiceTabella)) Then
       SetLayoutMode(eIndiceTabella, True)
@@ -400,7 +400,7 @@ Partial Module CalibrationGridHelper
 
     End With
 
-    ResetMovingCellItalic(eIndiceTabella, False)
+    PlaceholderHookB(eIndiceTabella, False)
 
     If Not (IsVectorFlagSet(eIndiceTabella)) Then
       SetLayoutMode(eIndiceTabella, True)
