@@ -24,3 +24,12 @@ Public Class apriCalibrazioneStartStop
         Cal02 = 2
     End Enum
 End Class
+
+''' <summary>
+''' The table kinds that carry a calibration array: 0 one read from a file, 1 an ECU page whose
+''' channels must be known to the ELF.
+''' </summary>
+Public Enum ENUM_CALIBRATION_ARRAY_MBx As Integer
+    MB0 = 0
+    MB1 = 1
+End Enum

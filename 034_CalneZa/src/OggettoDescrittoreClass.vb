@@ -302,4 +302,9 @@ Public Class OggettoDescrittoreClass
         End If
     End Sub
 
+    ''' <summary>The same, with the gains and offsets of a row's scaling (G1, O1, G2, O2).</summary>
+    Public Sub CalcolaParametriBasePerModifiche(ByVal scaling As GallaNor.ScaleConverter, ByVal MinEdit As Double, ByVal MaxEdit As Double, ByVal Format As String)
+        CalcolaParametriBasePerModifiche(scaling.G1, scaling.O1, scaling.G2, scaling.O2, MinEdit, MaxEdit, Format)
+    End Sub
+
 End Class

@@ -80,3 +80,27 @@ Public Enum eTipoOggetto As Integer
     var_float_D_2_not_txtlist = 212
     var_float_D_8_not_txtlist = 218
 End Enum
+
+Public Enum CurrentTabelType As Integer
+    ECT_Editor = 1
+End Enum
+
+Public Enum DMNode_RWType As Integer
+    ReadOnlyFromDevice = 1
+End Enum
+
+Namespace DevExpressObjects
+    ''' <summary>The tables whose edits are kept off line (0) or sent to the ECU (1).</summary>
+    Public Enum TabelTypes As Integer
+        TabTempoXDiagramma = 0
+        TabXDiagramma = 1
+    End Enum
+End Namespace
+
+Namespace ECTClassFORM
+    ''' <summary>The compare modes that compare raw values and physical values.</summary>
+    Public Enum MemberCompareEnum As Integer
+        memberValue = ComparisonModes.COMPARE_DISPLAY_ID_VAL
+        memberPhysical = ComparisonModes.COMPARE_TS_VAL
+    End Enum
+End Namespace

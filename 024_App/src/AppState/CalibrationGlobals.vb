@@ -89,6 +89,12 @@ Module CalibrationGlobals
         End Get
     End Property
 
+    Public ReadOnly Property Displays As DalmeTra.CalibC()
+        Get
+            Return CalibrationMenus
+        End Get
+    End Property
+
     Public Sub SetTableModified(ByVal indice_ui As Integer, ByVal value As Boolean)
         IsTableModified(indice_ui) = value
     End Sub

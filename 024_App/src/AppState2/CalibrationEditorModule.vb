@@ -341,7 +341,7 @@ Namespace AppState2
                             If My.Computer.Clock.TickCount - LastStandbyCheckTime > StandbyTimeoutMs Then
 
                                 ValutoSeInibireStandBy()
-                                Dim indice_prima_calibrazione_connessa As Integer = Calibration.Utilities.CalibrationUtilities.GetFirstConnectedCalibrationIndex()
+                                Dim indice_prima_calibrazione_connessa As Integer = Calibration.Utilities.CalibrationUtilities.FindInitializedCalibration()
                                 If indice_prima_calibrazione_connessa > -1 Then
 
                                     ' No probe while a reconnect is queued, so a link that is

@@ -514,5 +514,14 @@ Module CalibrationWindowModule
         Calibration.Comparison.ComparisonHelpers.RefreshMenus(False)
         MainMenuUi.MainMenuManager.UpdateReferenceLabel(CalibrationIndex)
     End Sub
+    ''' <summary>The connection state shown (4 off line), kept for the next change.</summary>
+    Public Sub SetConnectionState(ByVal state As Integer)
+        LastConnectionState = state
+    End Sub
+
+    ''' <summary>The windows on line show their communication state again.</summary>
+    Public Sub RefreshOnlineWindows(ByVal mode As Integer)
+        RefreshCommunicationHighlights()
+    End Sub
 End Module
 End Namespace

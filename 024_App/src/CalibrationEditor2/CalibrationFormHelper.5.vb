@@ -400,13 +400,13 @@ Partial Module CalibrationFormHelper
             ToolbarHelpers.ToolbarItemHelper.CheckItem(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON11")) ' vettore 2d
             ' When objectIndex is below 0 no descriptor flag is written, and the filter grid is
             ' hidden at the end instead.
-            If Not (objectIndex < 0) Then CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).TwoDChartIsVisible() = True
+            If Not (objectIndex < 0) Then CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).TwoDChartIsVisible = True
             ChartModeManager.RefreshChartStrip(calibIndex)
             ' Reset is hidden while the 2D chart is shown, which also disables F9.
             CalibrationGlobals.CalibrationMenus(calibIndex).SetToolbarItemVisibility(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON04"), False) 'reset 
         Else
             ToolbarHelpers.ToolbarItemHelper.UncheckItem(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON11")) ' vettore 2d
-            If Not (objectIndex < 0) Then CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).TwoDChartIsVisible() = False
+            If Not (objectIndex < 0) Then CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).TwoDChartIsVisible = False
             ' Reset comes back only when the current vector allows breakpoint changes, and then
             ' only if the calibration is not read-only. Otherwise its visibility is left as it
             ' was.
@@ -434,7 +434,7 @@ Partial Module CalibrationFormHelper
             If Not CalibrationGridHelper.IsGridVisible(calibIndex) Then
                 If (CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).StripRC = 3) Then
                     ToolbarHelpers.ToolbarItemHelper.UncheckItem(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON13")) ' Tabella
-                    If Not (objectIndex < 0) Then CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).TwoDChartIsVisible() = False
+                    If Not (objectIndex < 0) Then CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).TwoDChartIsVisible = False
                 Else
                     ToolbarHelpers.ToolbarItemHelper.CheckItem(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON12")) ' vettore 3d
                     Exit Sub
@@ -442,7 +442,7 @@ Partial Module CalibrationFormHelper
             Else
                 If (CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).StripRC = 3) Then
                     ToolbarHelpers.ToolbarItemHelper.UncheckItem(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON13")) ' Tabella
-                    If Not (objectIndex < 0) Then CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).TwoDChartIsVisible() = False
+                    If Not (objectIndex < 0) Then CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).TwoDChartIsVisible = False
                 End If
             End If
         Else
@@ -453,7 +453,7 @@ Partial Module CalibrationFormHelper
         End If
         ' BUTTON14 and the 3D flag are cleared on every pass that gets past the early exits.
         ToolbarHelpers.ToolbarItemHelper.UncheckItem(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON14"))
-        If Not (objectIndex < 0) Then CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).ThreeDChartIsVisible() = False
+        If Not (objectIndex < 0) Then CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).ThreeDChartIsVisible = False
         '---------------------------------------------------------'
         If Not CalibrationGridHelper.Is2DChartVisible(calibIndex) Or Not CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).StripRC = 2 Then
             CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).StripRC = 2
@@ -461,13 +461,13 @@ Partial Module CalibrationFormHelper
             ToolbarHelpers.ToolbarItemHelper.UncheckItem(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON11")) ' vettore 2d
             ToolbarHelpers.ToolbarItemHelper.UncheckItem(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON13")) ' Tabella
             ToolbarHelpers.ToolbarItemHelper.CheckItem(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON12")) ' vettore 3d
-            If Not (objectIndex < 0) Then CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).TwoDChartIsVisible() = True
+            If Not (objectIndex < 0) Then CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).TwoDChartIsVisible = True
             ' Reset is hidden while this strip is on, as in the 2D switch, so F9 is disabled too.
             CalibrationGlobals.CalibrationMenus(calibIndex).SetToolbarItemVisibility(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON04"), False) 'reset
 
         Else
             ToolbarHelpers.ToolbarItemHelper.UncheckItem(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON12")) ' vettore 3d
-            If Not (objectIndex < 0) Then CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).TwoDChartIsVisible() = False
+            If Not (objectIndex < 0) Then CType(CalibrationGlobals.Calibrations(calibIndex).OGGETTI_ARRAY(objectIndex), CalneZa.OggettoDescrittoreClass).TwoDChartIsVisible = False
             If CalibrationGlobals.Calibrations(calibIndex).BPModificabileNelVettoreCorrente Then CalibrationGlobals.CalibrationMenus(calibIndex).SetToolbarItemVisibility(CalibrationGlobals.CalibrationMenus(calibIndex).ToolStripVettore.Items("BUTTON04"), Not CalibrationGlobals.Calibrations(calibIndex).BasicCalibrationInfo.ReadOnlyFlag) 'reset 
         End If
         If (objectIndex < 0) Then CalibrationGridHelper.HideFilterGrid(calibIndex) Else CalibrationGridHelper.UpdateChartVisibility(calibIndex, objectIndex)

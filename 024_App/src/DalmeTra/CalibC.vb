@@ -68,6 +68,21 @@ Partial Public Class CalibC
     Private Sub SetUpdateTimer(ByVal value As Timer)
         UpdateTimer = value
     End Sub
+    Private Sub SetPrimaryNodeConnector(ByVal value As DevComponents.Tree.NodeConnector)
+        PrimaryNodeConnector = value
+    End Sub
+    Private Function GetPrimaryNodeConnector() As DevComponents.Tree.NodeConnector
+        Return PrimaryNodeConnector
+    End Function
+    Private Sub SetSecondaryNodeConnector(ByVal value As DevComponents.Tree.NodeConnector)
+        SecondaryNodeConnector = value
+    End Sub
+    Private Function GetSecondaryNodeConnector() As DevComponents.Tree.NodeConnector
+        Return SecondaryNodeConnector
+    End Function
+    Private Function GetUpdateTimer() As Timer
+        Return UpdateTimer
+    End Function
     Public ReadOnly Property ToolTip1 As ToolTip
         Get
             Return toolTipComponent

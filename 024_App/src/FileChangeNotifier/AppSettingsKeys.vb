@@ -5,18 +5,19 @@ Namespace FileChangeNotifier
 ''' ways; all are the same profile.
 ''' </summary>
 Module AppSettingsKeys
+    ''' <summary>The profile chosen at the start (CalibrationUtilities), without its ".USR".</summary>
+    Public UserName As String = ""
+
+    ''' <summary>Device folders searched besides the device list's own (none by default).</summary>
+    Public SettingsKey As New List(Of String)
+
     Public ReadOnly Property CurrentUserName As String
         Get
-            If CalibrationEditor.ApplicationModule.CurrentUser = "" Then
-                CalibrationEditor.ApplicationModule.CurrentUser = CStr(CalneZa.RegistryUtilityModule.GetJalriRiaSettingRegistryValue("UserName", "DEFAULT"))
-                If CalibrationEditor.ApplicationModule.CurrentUser = "" Then CalibrationEditor.ApplicationModule.CurrentUser = "DEFAULT"
+            If UserName = "" Then
+                UserName = CStr(CalneZa.RegistryUtilityModule.GetJalriRiaSettingRegistryValue("UserName", "DEFAULT"))
+                If UserName = "" Then UserName = "DEFAULT"
             End If
-            Return CalibrationEditor.ApplicationModule.CurrentUser
-        End Get
-    End Property
-    Public ReadOnly Property UserName As String
-        Get
-            Return CurrentUserName
+            Return UserName
         End Get
     End Property
     Public ReadOnly Property ConfigFile As String
@@ -30,11 +31,6 @@ Module AppSettingsKeys
         End Get
     End Property
     Public ReadOnly Property SettingsFile As String
-        Get
-            Return CurrentUserName
-        End Get
-    End Property
-    Public ReadOnly Property SettingsKey As String
         Get
             Return CurrentUserName
         End Get

@@ -18,5 +18,19 @@ Module LanguageStrings
     Public Function GetString(ByVal id As String, ByVal idDefault As String) As String
         Return GetText(id, idDefault)
     End Function
+
+    Public Function Lang_string(ByVal id As String, ByVal idDefault As String) As String
+        Return GetText(id, idDefault)
+    End Function
+
+    ''' <summary>
+    ''' The window's quantities are shown only when its calibration asks no password or the
+    ''' password was given.
+    ''' </summary>
+    Public Sub GestisciGestioneRiservataSelezionandoLeGrandezze(ByVal window As DalmeTra.CalibC, ByVal quantities As Control)
+        With AppState.CalibrationGlobals.Calibrations(window.myWindowIndex).BasicCalibrationInfo
+            quantities.Visible = Not .Parola_richiesta OrElse .Parola_Ok
+        End With
+    End Sub
 End Module
 End Namespace

@@ -1,4 +1,5 @@
-' The editor's pictures are not among the sources: each stands here as an empty 16x16 image, so
+' The editor's pictures are not among the sources: each stands here as an empty 16x16 image (the
+' print preview's icon as the system's application icon), so
 ' the toolbars, image lists and menus keep their places. cdfxmodel is the CDF-X file template that
 ' the CDFX export fills (My/cdfxmodel.xml, embedded).
 Namespace My.Resources
@@ -191,9 +192,9 @@ Namespace My.Resources
                 Return Blank()
             End Get
         End Property
-        Friend ReadOnly Property printpreview As System.Drawing.Bitmap
+        Friend ReadOnly Property printpreview As System.Drawing.Icon
             Get
-                Return Blank()
+                Return New System.Drawing.Icon(System.Drawing.SystemIcons.Application, 16, 16)
             End Get
         End Property
         Friend ReadOnly Property prompt_28 As System.Drawing.Bitmap

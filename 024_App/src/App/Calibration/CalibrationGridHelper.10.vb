@@ -102,7 +102,7 @@ Partial Module CalibrationGridHelper
                 If QStartAddress.IsOK = False Then
 
                     Call CalibrationUi.CalibrationStateReset.ResetCalibrationMenu(CalibrationMenus(e))
-                    Calibrations(e).ECTCommObj.MessaggioProblemaComunicazione(Devicename, CalibrationEditor.ApplicationModule.CalibrationDataSet, LanguageId)
+                    Calibrations(e).ECTCommObj.MessaggioProblemaComunicazione(Devicename, CalibrationEditor.ApplicationModule.CalibrationDataSet, LanguageId, "")
                     SubsetD.Dispose()
                     Return
                 End If

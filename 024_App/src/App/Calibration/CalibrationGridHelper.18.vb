@@ -162,7 +162,7 @@ Partial Module CalibrationGridHelper
                 CalibrationStateReset.ResetGridState(CalibrationMenus(calIndex).Grid_New)
 
             Case 4
-                LoadObjectView(calIndex, objectIndex, forceReload)
+                LoadObjectTable(calIndex, objectIndex, forceReload)
                 CalibrationStateReset.ResetGridState(CalibrationMenus(calIndex).Grid_New)
 
             Case 5

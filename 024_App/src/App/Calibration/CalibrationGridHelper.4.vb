@@ -104,7 +104,7 @@ Partial Module CalibrationGridHelper
                                             DatoInByte(lastMessagesNum0Based) = DatoInDato_Byte(idxLoop0_based - 1)
                                         Next
 
-                                        Calibrations(idxBackground).ECTCommObj.SCO_WriteCAN_ArrayBytes_Versioni(Calibrations(idxBackground).BasicCalibrationInfo.Devicename, abs_address + wholeMessagesNum0based, DatoInByte, 1, CInt(numOfElement))
+                                        Calibrations(idxBackground).ECTCommObj.SCO_WriteCAN_ArrayBytes_Versioni(Calibrations(idxBackground).BasicCalibrationInfo.Devicename, CULng(abs_address + wholeMessagesNum0based), DatoInByte, 1, CInt(numOfElement))
                                         wholeMessagesNum0based += numOfElement
                                         msPause(CShort(Calibrations(idxBackground).BasicCalibrationInfo.DD_ByteUpdateDelay) * MaxBytesPerWrite)
                                     Loop
@@ -118,7 +118,7 @@ Partial Module CalibrationGridHelper
                                     For idxLoop0_based = 1 To NumBytes
                                         DatoInByte(1) = DatoInDato_Byte(idxLoop0_based - 1)
 
-                                        Calibrations(idxBackground).ECTCommObj.SCO_WriteCAN_ArrayBytes_Versioni(Calibrations(idxBackground).BasicCalibrationInfo.Devicename, abs_address + (idxLoop0_based - 1), DatoInByte, 1, 1)
+                                        Calibrations(idxBackground).ECTCommObj.SCO_WriteCAN_ArrayBytes_Versioni(Calibrations(idxBackground).BasicCalibrationInfo.Devicename, CULng(abs_address + (idxLoop0_based - 1)), DatoInByte, 1, 1)
                                         msPause(CShort(Calibrations(idxBackground).BasicCalibrationInfo.DD_ByteUpdateDelay))
                                     Next
 

@@ -54,11 +54,20 @@ Partial Module CalibrationGridHelper
         ChartVisibilityHelpers.ChartVisibilityService.RefreshChartVisibility(calIndex)
     End Sub
 
-    ''' <summary>A limit changed: the charts and the compare marks show the objects again.</summary>
-    Public Sub UpdateLinkedObjects(ByVal calIndex As Integer, ByVal objectName As String)
+    ''' <summary>
+    ''' A value changed: the charts and the compare marks show the objects again. True when other
+    ''' objects carry the same factory name (linked to it), so the menus must follow.
+    ''' </summary>
+    Public Function UpdateLinkedObjects(ByVal calIndex As Integer, ByVal objectName As String) As Boolean
         ChartLayoutHelpers.ChartModeManager.RedrawChart(calIndex)
         CalibrationMenus(calIndex).ValutaCompare()
-    End Sub
+        If Trim(objectName) = "" Then Return False
+        Dim count As Integer = 0
+        For i As Integer = 1 To Calibrations(calIndex).num_oggetti
+            If String.Equals(Trim(StringModule.StringaNonNull(CType(Calibrations(calIndex).OGGETTI_ARRAY(i), OggettoDescrittoreClass).FactoryName)), Trim(objectName), StringComparison.OrdinalIgnoreCase) Then count += 1
+        Next
+        Return count > 1
+    End Function
 
     ''' <summary>
     ''' Asks for a value between minimum and maximum (scaled as the object shows it); cancelled is

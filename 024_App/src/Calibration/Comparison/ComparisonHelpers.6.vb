@@ -21,20 +21,18 @@ Partial Module ComparisonHelpers
         ' Only slots 0 to 3 are scanned, and the lowest matching slot wins.
         For m_i = 0 To 3
             'cerca solo fra i grafici ANALOGICI caricati ed abilitati e con contatore non impostato
-            With AppState.CalibrationGlobals
-                If Not .Calibrations(m_i).ReferenceCalibrationType Then
-                    If .Calibrations(m_i).CalibrazioneCaricata Then
-                        If (.Calibrations(m_i).BasicCalibrationInfo.TabelType = TableTypes.ANALOGICO) Or (.Calibrations(m_i).BasicCalibrationInfo.TabelType = TableTypes.SPECIALE) Then
+                If Not AppState.CalibrationGlobals.Calibrations(m_i).ReferenceCalibrationType Then
+                    If AppState.CalibrationGlobals.Calibrations(m_i).CalibrazioneCaricata Then
+                        If (AppState.CalibrationGlobals.Calibrations(m_i).BasicCalibrationInfo.TabelType = TableTypes.ANALOGICO) Or (AppState.CalibrationGlobals.Calibrations(m_i).BasicCalibrationInfo.TabelType = TableTypes.SPECIALE) Then
                             ' A finestra_confronto of zero or more means the table is linked to a
                             ' compare window.
-                            If Not (.Calibrations(m_i).finestra_confronto < 0) Then
+                            If Not (AppState.CalibrationGlobals.Calibrations(m_i).finestra_confronto < 0) Then
                                 search_index = m_i
                                 Exit For
                             End If
                         End If
                     End If
                 End If
-            End With
         Next
 
         If search_index = -1 Then ' disattiva bottoni su interfaccia principale

@@ -327,5 +327,20 @@ Module CalibrationUtilities
         AppState.CalibrationGlobals.Calibrations(index).ComunicazioneInizializzata = False
         AppState.CalibrationGlobals.Calibrations(index).device_selezionato_fullpathname_durante_ultima_ricerca_inizio_tabella_statica = ""
     End Sub
+    ''' <summary>The first open editing window (not a reference one); -1 when none is open.</summary>
+    Public Function GetActiveEditorIndex() As Integer
+        For index As Integer = 0 To UBound(AppState.CalibrationGlobals.Calibrations)
+            If AppState.CalibrationGlobals.Calibrations(index).FormLoaded AndAlso Not AppState.CalibrationGlobals.Calibrations(index).ReferenceCalibrationType Then Return index
+        Next
+        Return -1
+    End Function
+
+    ''' <summary>The first open window on an ECU page (TabelType 1), whose line can be opened; -1 when none.</summary>
+    Public Function SCO_indice_primo_device_disponibile_per_connessione() As Integer
+        For index As Integer = 0 To UBound(AppState.CalibrationGlobals.Calibrations)
+            If AppState.CalibrationGlobals.Calibrations(index).FormLoaded AndAlso AppState.CalibrationGlobals.Calibrations(index).BasicCalibrationInfo.TabelType = 1 Then Return index
+        Next
+        Return -1
+    End Function
 End Module
 End Namespace
