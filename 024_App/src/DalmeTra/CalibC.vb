@@ -1,5 +1,6 @@
 Imports CalneZa
 Imports App.Calibration
+Imports TalvaLor.Calibration
 
 Namespace DalmeTra
 ''' <summary>
@@ -258,6 +259,34 @@ Partial Public Class CalibC
         Catch ex As Exception
             CommonModuleAC.SuperDebugPrint(ex.Message)
         End Try
+    End Sub
+#End Region
+
+#Region "CDFX and ECSX import"
+    ''' <summary>The key field of CDFX or ECSX imports, kept in the profile (read back by LoadSettings) and marked in the menu.</summary>
+    Private Sub SaveKeyField(ByVal section As String, ByVal keyField As KeyFieldEnum)
+        CalibrationEditor.ApplicationModule.SharedData.Salva_Settaggi(CalibrationEditor.ApplicationModule.RemoteDeviceManagement, CalibrationEditor.ApplicationModule.CurrentAlterDevice, FileChangeNotifier.AppSettingsKeys.CurrentUserName, section, "KeyField", CStr(CInt(keyField)), False, False)
+        If section = "CDFX" Then
+            CDFX_UseFactoryNameAsSearchKeyMenu.Checked = (keyField = KeyFieldEnum.FactoryName)
+        Else
+            ECSX_UseFactoryNameAsSearchKeyMenu.Checked = (keyField = KeyFieldEnum.FactoryName)
+            ECSX_UseDisplayIdentifierAsSearchKeyMenu.Checked = (keyField = KeyFieldEnum.DisplayId_Field)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Imports the values of a CDFX or ECSX file (kind "|CDFX|" or "|ECSX|") chosen by the user into
+    ''' this window's calibration, matching objects on the key field (0 index/factory name,
+    ''' 1 display identifier, 2 name).
+    ''' </summary>
+    Public Sub CDFXManagement(ByVal keyField As Integer, ByVal kind As String)
+        Dim extension As String = Trim(Replace(kind, "|", ""))
+        Using dialog As New OpenFileDialog
+            dialog.Filter = extension & " file (*." & extension & ")|*." & extension
+            dialog.Title = Localization.LanguageStrings.GetText("OPEN_XCALIBRATION_TITLE", "STANDARD_OPEN")
+            If dialog.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
+            CalibrationFiles.CalibrationLoader.ApplyCalibrationFromXml(myWindowIndex, dialog.FileName, CType(keyField, KeyFieldEnum))
+        End Using
     End Sub
 #End Region
 

@@ -512,11 +512,13 @@ Partial Public Class CalibC
     End Sub
 
     Private Sub ECSX_UseFactoryNameAsSearchKeyMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ECSX_UseFactoryNameAsSearchKeyMenu.Click
-
+        AppState.CalibrationGlobals.SecondaryKeyField = KeyFieldEnum.FactoryName
+        SaveKeyField("ECSX", AppState.CalibrationGlobals.SecondaryKeyField)
     End Sub
 
     Private Sub HandleUnusedTreeEvent(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ECSX_UseDisplayIdentifierAsSearchKeyMenu.Click
-
+        AppState.CalibrationGlobals.SecondaryKeyField = KeyFieldEnum.DisplayId_Field
+        SaveKeyField("ECSX", AppState.CalibrationGlobals.SecondaryKeyField)
     End Sub
 
 
@@ -616,7 +618,8 @@ Partial Public Class CalibC
     End Sub
 
     Private Sub HandleUnusedResizeEvent(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CDFX_UseFactoryNameAsSearchKeyMenu.Click
-
+        AppState.CalibrationGlobals.PrimaryKeyField = KeyFieldEnum.FactoryName
+        SaveKeyField("CDFX", AppState.CalibrationGlobals.PrimaryKeyField)
     End Sub
 
     Private Sub OnEcsxKeyFieldChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles XMLImport.Click

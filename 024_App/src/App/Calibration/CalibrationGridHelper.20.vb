@@ -40,7 +40,7 @@ Namespace App.Calibration
             ' The steps from here on run on success and failure alike, so toolbar, menus and
             ' labels always match the state just set.
             SetLayoutMode(IndiceDispositivo, False)
-            UpdateToolbarState(IndiceDispositivo, Calibrations(IndiceDispositivo).indice_oggetto)
+            UpdateToolbarState(IndiceDispositivo, AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).indice_oggetto)
             CalibrationFiles.CalibrationLoader.SetInputsReadOnly(IndiceDispositivo)
             MainMenuUi.MainMenuManager.UpdateMainMenuState()
             MainMenuUi.MainMenuManager.UpdateCalibrationMenus()

@@ -93,7 +93,7 @@ Partial Module CalibrationGridHelper
             CalibrationUtilities.IsFileDialogOpen = mylockUpdate
 
             Dim lFlagAnswerYES As Boolean = False
-            CalibrationGlobals.Calibrations(calibIndex).DIRTROVATA_EDITOR = FileModule.GetPath(MainWindow.GetSaveDialog().FileName)
+            CalibrationGlobals.Calibrations(calibIndex).DIRTROVATA_EDITOR = CalneZa.FileModule.GetPath(MainWindow.GetSaveDialog().FileName)
 
             If File.Exists(MainWindow.GetSaveDialog().FileName) Then
                 Dim args(0) As String
@@ -115,7 +115,7 @@ Partial Module CalibrationGridHelper
 
 
 
-                fileNameNoExt = FileModule.GetFileWithoutExt(MainWindow.GetSaveDialog().FileName)
+                fileNameNoExt = CalneZa.FileModule.GetFileWithoutExt(MainWindow.GetSaveDialog().FileName)
                 ApplicationModule.SharedData.Salva_Settaggi(ApplicationModule.RemoteDeviceManagement, ApplicationModule.CurrentAlterDevice, AppSettingsKeys.ApplicationKey, "Editor", "DefaultSaveEXT" & CStr(CalibrationGlobals.Calibrations(calibIndex).Requested_Calibration_Type).Trim, IO.Path.GetExtension(MainWindow.GetSaveDialog().FileName).ToUpper(), False, False)
 
 
@@ -175,7 +175,7 @@ Partial Module CalibrationGridHelper
         Dim fileExt As String = ""
         If Len(Trim(MainWindow.GetSaveDialog().FileName)) > 4 Then
             fileName = Trim(MainWindow.GetSaveDialog().FileName)
-            fileExt = "." & FileModule.GetExtension(fileName)
+            fileExt = "." & CalneZa.FileModule.GetExtension(fileName)
         Else
             Exit Sub
         End If
