@@ -5,6 +5,7 @@ Namespace Localization
 ''' </summary>
 Module LanguageStrings
     Public Function GetLocalizedString(ByVal tableName As String, ByVal id As String, ByVal arg() As String) As String
+        If CalibrationEditor.ApplicationModule.SettingsDataSet Is Nothing Then Return ""
         Return CalneZa.EvneZa.GetMenuItem(CalibrationEditor.ApplicationModule.SettingsDataSet, tableName, AppState.CalibrationGlobals.LanguageCode, id, "", arg)
     End Function
 
@@ -12,6 +13,7 @@ Module LanguageStrings
     ''' A text of the main window's table, or the text of idDefault when id has none.
     ''' </summary>
     Public Function GetText(ByVal id As String, ByVal idDefault As String) As String
+        If CalibrationEditor.ApplicationModule.SettingsDataSet Is Nothing Then Return ""
         Return CalneZa.EvneZa.GetMenuItem(CalibrationEditor.ApplicationModule.SettingsDataSet, "frmMDI", AppState.CalibrationGlobals.LanguageCode, id, idDefault)
     End Function
 
@@ -32,5 +34,11 @@ Module LanguageStrings
             quantities.Visible = Not .Parola_richiesta OrElse .Parola_Ok
         End With
     End Sub
+
+    ''' <summary>A text of the table, or fallback when the menu texts have none.</summary>
+    Public Function TextOrDefault(ByVal tableName As String, ByVal id As String, ByVal fallback As String) As String
+        Dim text As String = GetLocalizedString(tableName, id, Nothing)
+        Return If(text = "", fallback, text)
+    End Function
 End Module
 End Namespace

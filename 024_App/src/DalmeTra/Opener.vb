@@ -1,0 +1,81 @@
+Imports AppState.CalibrationGlobals
+
+Namespace DalmeTra
+''' <summary>
+''' The start of a calibration window: the device whose calibration it edits, and whether it is
+''' opened from a file or read from the ECU's calibration page (on line). Cancel closes the window.
+''' </summary>
+Public Class Opener
+    Inherits Form
+
+    Private ReadOnly windowIndex As Integer
+    Private ReadOnly deviceList As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 360}
+    Private ReadOnly fromFile As New RadioButton With {.Checked = True, .AutoSize = True}
+    Private ReadOnly fromEcu As New RadioButton With {.AutoSize = True}
+    Private ReadOnly tableNumber As New NumericUpDown With {.Minimum = 1, .Maximum = 255, .Value = 1, .Width = 60}
+    Private ReadOnly okButton As New Button With {.DialogResult = DialogResult.OK}
+    Private ReadOnly cancelButton As New Button With {.DialogResult = DialogResult.Cancel}
+    Private ReadOnly deviceIndexes As New List(Of Integer)
+
+    Public Sub New(ByVal index As Integer)
+        windowIndex = index
+        Name = "Opener"
+        FormBorderStyle = FormBorderStyle.FixedDialog
+        StartPosition = FormStartPosition.CenterParent
+        MaximizeBox = False
+        MinimizeBox = False
+        Text = Localization.LanguageStrings.TextOrDefault("Opener", "TITLE", "Open calibration")
+        fromFile.Text = Localization.LanguageStrings.TextOrDefault("Opener", "FROMFILE", "Calibration file")
+        fromEcu.Text = Localization.LanguageStrings.TextOrDefault("Opener", "FROMECU", "ECU calibration page")
+        okButton.Text = "OK"
+        cancelButton.Text = Localization.LanguageStrings.TextOrDefault("Opener", "CANCEL", "Cancel")
+        fromEcu.Enabled = AppState2.CalibrationEditorModule.IsOnline
+        Dim layout As New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 2, .AutoSize = True, .Padding = New Padding(8)}
+        layout.Controls.Add(New Label With {.Text = Localization.LanguageStrings.TextOrDefault("Opener", "DEVICE", "Device"), .AutoSize = True}, 0, 0)
+        layout.Controls.Add(deviceList, 1, 0)
+        layout.Controls.Add(fromFile, 1, 1)
+        layout.Controls.Add(fromEcu, 1, 2)
+        layout.Controls.Add(tableNumber, 1, 3)
+        Dim buttons As New FlowLayoutPanel With {.AutoSize = True, .FlowDirection = FlowDirection.RightToLeft, .Dock = DockStyle.Fill}
+        buttons.Controls.Add(cancelButton)
+        buttons.Controls.Add(okButton)
+        layout.Controls.Add(buttons, 1, 4)
+        Controls.Add(layout)
+        AcceptButton = okButton
+        CancelButton = cancelButton
+        AutoSize = True
+        AutoSizeMode = AutoSizeMode.GrowAndShrink
+        FillDevices()
+    End Sub
+
+    ''' <summary>The devices of the device list (main devices), the window's own first.</summary>
+    Private Sub FillDevices()
+        Dim devices As DorroLio.EvmeLor = Calibrations(windowIndex).CalibECTDevicesXMLClassObj
+        If devices Is Nothing OrElse devices.DevicesDataSet Is Nothing OrElse Not devices.DevicesDataSet.Tables.Contains("Devices") Then Exit Sub
+        Dim rows As DataRowCollection = devices.DevicesDataSet.Tables("Devices").Rows
+        For i As Integer = 0 To rows.Count - 1
+            deviceIndexes.Add(i)
+            deviceList.Items.Add(devices.GetDevice_BaseNameFromDeviceDatabaseIndex(i) & " - " & devices.GetDevice_Description(i))
+            If String.Equals(devices.GetDevice_PathAndCompleteName(i), Calibrations(windowIndex).Device_selezionato_fullPathDeviceName, StringComparison.OrdinalIgnoreCase) Then deviceList.SelectedIndex = i
+        Next
+        If deviceList.SelectedIndex < 0 AndAlso deviceList.Items.Count > 0 Then deviceList.SelectedIndex = 0
+    End Sub
+
+    Protected Overrides Sub OnFormClosed(ByVal e As FormClosedEventArgs)
+        MyBase.OnFormClosed(e)
+        If DialogResult = DialogResult.OK AndAlso deviceList.SelectedIndex >= 0 Then
+            With Calibrations(windowIndex)
+                .Device_selezionato_fullPathDeviceName = .CalibECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(deviceIndexes(deviceList.SelectedIndex))
+                If fromEcu.Checked Then
+                    .BasicCalibrationInfo.TabelType = 1
+                    CalibrationFiles.CalibrationLoader.LoadDeviceCalibrationTable(windowIndex, CInt(tableNumber.Value))
+                    Exit Sub
+                End If
+                .BasicCalibrationInfo.TabelType = 0
+            End With
+            If CalibrationFiles.CalibrationLoader.OpenCalibrationFile(windowIndex, "", False) Then Exit Sub
+        End If
+        CalibrationEditor2.CalibrationFormHelper.CloseCalibrationEditor(windowIndex)
+    End Sub
+End Class
+End Namespace
