@@ -7,6 +7,7 @@ Namespace My
 Partial Friend Class MyApplication
     Private Sub MyApplication_Startup(ByVal sender As Object, ByVal e As ApplicationServices.StartupEventArgs) Handles Me.Startup
         CalibrationEditor.ApplicationModule.AboutDialog = New CalneZa.AboutBox(My.Application.Info)
+        CalibrationEditor.ApplicationModule.GpsSettings = New CalneZa.ECTGPSettings(Environment.SpecialFolder.ApplicationData, My.Application.Info.AssemblyName)
         CalibrationEditor.ApplicationModule.RemoteDeviceStarter = New RemoteDeviceManagementStartStop.RemoteDeviceManagementStartStopClass()
         CalibrationEditor.ApplicationModule.RemoteDeviceStarter.InitRemoting(CalibrationEditor.ApplicationModule.RemoteDeviceManagement)
         CalibrationEditor.ApplicationModule.RemoteChartStarter = New RemotableChartValueGetSetStartStop.RemotableChartValueGetSetStartStopClass()
