@@ -124,8 +124,8 @@ Public Class DeviceLibraryTests
             list.LoadDeviceList(Nothing, Nothing, EvmeLor.AlterDeviceEnum.CanAlterDevice, "TEST", False, False, False)
             Dim ds As DataSet = Nothing, locked, encrypted As Boolean
             list.MyReadXML_general(Nothing, EvmeLor.AlterDeviceEnum.CanAlterDevice, ds, file, locked, encrypted)
-            Dim cal As New Calibration(0, New SyneBex("127.0.0.1", False), False, list, Nothing, EvmeLor.AlterDeviceEnum.CanAlterDevice, New List(Of String))
-            Assert.True(cal.CreaFileBinarioCheContieneIDatiDellaCalibrazione(True, Nothing, False, file, ds, False, 0, calFile, "CAL1", image, Calibration.KeyFieldEnum.FactoryName))
+            Dim cal As New TalvaLor.Calibration(0, New SyneBex("127.0.0.1", False), False, list, Nothing, EvmeLor.AlterDeviceEnum.CanAlterDevice, New List(Of String))
+            Assert.True(cal.CreaFileBinarioCheContieneIDatiDellaCalibrazione(True, Nothing, False, file, ds, False, 0, calFile, "CAL1", image, TalvaLor.Calibration.KeyFieldEnum.FactoryName))
             ' The control byte of the name becomes a space; the checksum is the XOR of the words
             ' around it: &H2041 Xor &H4433 = &H6472, low byte first.
             Assert.Equal(New Byte() {&H41, &H20, &H72, &H64, &H33, &H44}, IO.File.ReadAllBytes(image))
@@ -133,7 +133,7 @@ Public Class DeviceLibraryTests
             ' A checksum kind the library does not know is refused.
             ds.Tables("CalibrationValues").Rows(1)("SubType") = 9
             IO.File.Delete(image)
-            Assert.False(cal.CreaFileBinarioCheContieneIDatiDellaCalibrazione(True, Nothing, False, file, ds, False, 0, calFile, "CAL1", image, Calibration.KeyFieldEnum.FactoryName))
+            Assert.False(cal.CreaFileBinarioCheContieneIDatiDellaCalibrazione(True, Nothing, False, file, ds, False, 0, calFile, "CAL1", image, TalvaLor.Calibration.KeyFieldEnum.FactoryName))
         End Using
     End Sub
 
@@ -165,7 +165,7 @@ Public Class DeviceLibraryTests
         Dim ecu As New SyneBex("127.0.0.1", False)
         ecu.DevIDVAR.Add("ABC", New DeviceMapClass With {.LSBMSB = True})
         Using list As New EvmeLor()
-            Dim cal As New Calibration(0, ecu, False, list, Nothing, EvmeLor.AlterDeviceEnum.CanAlterDevice, New List(Of String))
+            Dim cal As New TalvaLor.Calibration(0, ecu, False, list, Nothing, EvmeLor.AlterDeviceEnum.CanAlterDevice, New List(Of String))
             cal.BasicCalibrationInfo.Devicename = "ABC"
             cal.BasicCalibrationInfo.num_bytes_tabella = 8
             cal.Tabella_array_0based = {2, 0, 10, 0, 244, 1, 100, 0}

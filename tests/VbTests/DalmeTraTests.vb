@@ -1,0 +1,91 @@
+Imports System.IO
+Imports System.Reflection
+Imports CalneZa
+Imports DorroLio
+Imports Xunit
+
+' The calibration editor (024): its settings, texts and calibration windows set up as its start
+' does, in a data folder made like the README's; then one test a job.
+Public Class DalmeTraStart
+    Implements IDisposable
+
+    Public ReadOnly DataDir As String = Path.Combine(Path.GetTempPath(), "ect-dt-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly oldDir As String = Environment.CurrentDirectory
+    Private ReadOnly oldPath As Object = RegistryUtilityModule.GetJalriRiaSettingRegistryValue("Path", Nothing)
+
+    Public Sub New()
+        Dim source As String = Path.Combine(AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data")
+        Dim link As String = Path.Combine(source, "User")
+        For Each dir As String In Directory.GetDirectories(source, "*", SearchOption.AllDirectories)
+            If Not dir.StartsWith(link) Then Directory.CreateDirectory(dir.Replace(source, DataDir))
+        Next
+        For Each file As String In Directory.GetFiles(source, "*", SearchOption.AllDirectories)
+            If Not file.StartsWith(link) Then System.IO.File.Copy(file, file.Replace(source, DataDir))
+        Next
+        Process.Start("ln", "-s USER """ & Path.Combine(DataDir, "User") & """").WaitForExit()
+        Environment.CurrentDirectory = DataDir
+        RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", ".")
+        CalibrationEditor.ApplicationModule.SettingsDataSet = New DataSet
+        CalibrationEditor.ApplicationModule.CalibrationDataSet = New DataSet
+        EvneZa.CaricaFileMenu("DalmeTra", CalibrationEditor.ApplicationModule.SettingsDataSet)
+        EvneZa.CaricaFileMenu("MelsaVik", CalibrationEditor.ApplicationModule.CalibrationDataSet)
+        CalibrationEditor.ApplicationModule.SharedData = New EvmeLor
+        CalibrationEditor.ApplicationModule.InitializeImages()
+        CalibrationEditor.ApplicationModule.ResetCalibrationState()
+        ReDim AppState.CalibrationGlobals.Calibrations(0)
+        ReDim AppState.CalibrationGlobals.CalibrationMenus(0)
+        AppState.CalibrationGlobals.Calibrations(0) = New TalvaLor.Calibration(0, Nothing, False, CalibrationEditor.ApplicationModule.SharedData, Nothing, CalibrationEditor.ApplicationModule.CurrentAlterDevice, FileChangeNotifier.AppSettingsKeys.SettingsKey)
+        AppState.CalibrationGlobals.CalibrationMenus(0) = New DalmeTra.CalibC(0, Nothing)
+    End Sub
+
+    ''' <summary>A designer control of the window (they are the window's own, not public).</summary>
+    Public Shared Function Part(Of T)(ByVal window As DalmeTra.CalibC, ByVal name As String) As T
+        Return CType(window.GetType().GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(window), T)
+    End Function
+
+    Public Shared Function Setting(ByVal section As String, ByVal key As String) As String
+        Return CalibrationEditor.ApplicationModule.SharedData.Carica_Settaggi(Nothing, CalibrationEditor.ApplicationModule.CurrentAlterDevice, FileChangeNotifier.AppSettingsKeys.CurrentUserName, section, key, False)
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Environment.CurrentDirectory = oldDir
+        If oldPath IsNot Nothing Then RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", oldPath)
+        Directory.Delete(DataDir, True)
+    End Sub
+End Class
+
+<CollectionDefinition("DalmeTra", DisableParallelization:=True)>
+Public Class DalmeTraCollection
+    Implements ICollectionFixture(Of DalmeTraStart)
+End Class
+
+<Collection("DalmeTra")>
+Public Class DalmeTraTests
+    Private ReadOnly window As DalmeTra.CalibC = AppState.CalibrationGlobals.CalibrationMenus(0)
+
+    Public Sub New(ByVal start As DalmeTraStart)
+    End Sub
+
+    <Fact>
+    Public Sub AlignmentButtonsTurnThe3DSplitAndKeepTheSetting()
+        Dim split As SplitContainer = DalmeTraStart.Part(Of SplitContainer)(window, "SplitGridE3d")
+        DalmeTraStart.Part(Of ToolStripButton)(window, "ButtonALV").PerformClick()
+        Assert.Equal(Orientation.Vertical, split.Orientation)
+        Assert.True(CalibrationEditor.ApplicationModule.Vertical3DAlignment)
+        Assert.Equal("1", DalmeTraStart.Setting("Editor_3DChart_Alignment", "Vertical"))
+
+        ' The profile is read through a cache keyed on the file's time, kept to the second.
+        Threading.Thread.Sleep(1100)
+        DalmeTraStart.Part(Of ToolStripButton)(window, "ButtonALH").PerformClick()
+        Assert.Equal(Orientation.Horizontal, split.Orientation)
+        Assert.False(CalibrationEditor.ApplicationModule.Vertical3DAlignment)
+        Assert.Equal("0", DalmeTraStart.Setting("Editor_3DChart_Alignment", "Vertical"))
+    End Sub
+
+    <Fact>
+    Public Sub ZoomBarScalesTheMapTree()
+        DalmeTraStart.Part(Of TrackBar)(window, "trackBarZoom").Value = 150
+        Assert.Equal("150%", DalmeTraStart.Part(Of Label)(window, "labelZoom").Text)
+        Assert.Equal(1.5F, DalmeTraStart.Part(Of DevComponents.Tree.TreeGX)(window, "AlberoMappa").Zoom)
+    End Sub
+End Class
