@@ -180,14 +180,21 @@ Public Class SyneBex
         DLL = -1000
         CAUSA_INDETERMINATA = 100
         CHECKSUM_ERRATA = 101
+        ' The programmer's (017) names: an unknown cause, the network, and causes this client never
+        ' detects (serial port, locked PC, software dongle).
+        SCONOSCIUTO = CAUSA_INDETERMINATA
+        RETE = COMUNICAZIONE
+        PORTA_SERIALE = 102
+        PC_BLOCCATO = 103
+        SOFTDOG = 104
         ' Reasons of the permission-key reading that the calibration editor reports.
         COMUNICAZIONE_OK = 1
-        INDECISO = 102
-        CANCELLATO_DAUTENTE = 103
-        NESSUNA_USB_KEY = 104
-        USB_KEY_NON_LEGGIBILE = 105
-        AUTORIZZAZIONE_INVALIDA = 106
-        ERRORE_AUTORIZZAZIONE = 107
+        INDECISO = 110
+        CANCELLATO_DAUTENTE = 111
+        NESSUNA_USB_KEY = 112
+        USB_KEY_NON_LEGGIBILE = 113
+        AUTORIZZAZIONE_INVALIDA = 114
+        ERRORE_AUTORIZZAZIONE = 115
     End Enum
 
     ''' <summary>
@@ -4263,6 +4270,13 @@ Download_From_ECU_Memory_bytes_error:
 
         Return (XAStartAddress)
 
+    End Function
+
+    ''' <summary>
+    ''' The IEEE float of NByte bytes (4 or 8) in the 1-based Buffer, read as GeneralReadDataFromBuffer reads integers.
+    ''' </summary>
+    Public Function GeneralReadFloatDataFromBuffer(Buffer() As Byte, NByte As Integer, LSBMSB As Boolean, ByRef OkValue As Boolean) As Double
+        Return MathModule.GeneralReadFloatDataFromBuffer(Buffer.Skip(1).ToArray(), NByte, LSBMSB, OkValue)
     End Function
 
 End Class

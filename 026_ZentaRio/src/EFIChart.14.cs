@@ -12,7 +12,6 @@ using Arction.WinForms.Charting.Axes;
 using Arction.WinForms.Charting.Titles;
 using Arction.WinForms.Charting.Views.ViewXY;
 using ElneTix;
-using ECTChartLibrary;
 using CalneZa;
 using ECTSCLibrary2;
 using Microsoft.VisualBasic;
@@ -564,7 +563,7 @@ namespace ZentaRio
             // The grid is refreshed once, after every series has been updated, rather than row by
             // row.
             RefreshSeriesGrid();
-            PositionGridChartSplit(ChannelGridAndChartSplitAutoPosition);
+            FitSplitterToGridColumns(ChannelGridAndChartSplitAutoPosition);
         }
 
         private void OnSeriesTitleMouseMove(object sender, MouseEventArgs e)
@@ -730,7 +729,7 @@ namespace ZentaRio
 
         private void OnSplitterMoved(object sender, EventArgs e)
         {
-            PositionGridChartSplit(ChannelGridAndChartSplitAutoPosition);
+            FitSplitterToGridColumns(ChannelGridAndChartSplitAutoPosition);
         }
 
         public void RegenEvents()
@@ -869,7 +868,7 @@ namespace ZentaRio
         /// <summary></summary>
         private void OnAutoPositionRequested(object sender, EventArgs e)
         {
-            PositionGridChartSplit(true);
+            FitSplitterToGridColumns(true);
         }
 
         /// The function <c>ClearChannelHistoy</c> deletes the channel history file after the user's confirmation.

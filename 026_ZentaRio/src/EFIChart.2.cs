@@ -3,8 +3,7 @@ using System.Linq;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Windows.Forms;
-using NativeInterop;
-using static ProjectLibrary;
+using static ZentaRio.ProjectLibrary;
 using Arction.WinForms.Charting;
 using Arction.WinForms.Charting.Axes;
 using Arction.WinForms.Charting.Annotations;
@@ -681,7 +680,7 @@ namespace ZentaRio
                 if ((givenX < minXLimit) || (givenX > maxXLimit))
                 {
                     PlayTask = false;
-                    PlayingAnimation();
+                    RaisePlayStopped();
                     return;
                 }
             }

@@ -66,7 +66,7 @@ Namespace My
             StartupModule.IsUpdateAvailable = e.CommandLine.Contains("/DEBUGFILE")
 
             ' Carico Indirizzi Ip
-            StartupModule.Ip = TalvaLor.EvneZa.GetIps(StartupModule.IsUpdateAvailable)
+            StartupModule.ServerNodes = TalvaLor.EvneZa.GetIps(StartupModule.IsUpdateAvailable)
 
             StartupModule.RemoteDeviceManagementStarter = New RemoteDeviceManagementStartStop.RemoteDeviceManagementStartStopClass()
             Call StartupModule.RemoteDeviceManagementStarter.InitRemoting(StartupModule.RemoteDeviceManager)
@@ -95,6 +95,11 @@ Namespace My
                     Case "/EXPLAIN", "-EXPLAIN"
                         StartupModule.DebugMode = True
                     Case Else
+                        ' /LINE<n>: the communication line the main menu chose (a bare /LINE names
+                        ' none, and 0 stays).
+                        If UCase(Trim(s)).StartsWith("/LINE") Or UCase(Trim(s)).StartsWith("-LINE") Then
+                            StartupModule.PortNumber = CInt(Val(Trim(s).Substring("/LINE".Length)))
+                        End If
                         'find a file declaration
                         If UCase(Trim(s)).StartsWith("/FILE") Or UCase(Trim(s)).StartsWith("-FILE") Then
                             s = UCase(Trim(s))
@@ -108,7 +113,7 @@ Namespace My
                                 strParam = s.Substring("-FILE".Length, s.Length - "-FILE".Length)
 
                                 If Not IO.File.Exists(strParam) Then
-                                    MsgBox(My.Application.Info.AssemblyName & " received a request to flash a device using instructions written in a XML file" & vbCrLf & strParam & vbCrLf & "that does not exist", MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Error")
+                                    MsgBox(My.Application.Info.AssemblyName & " received a request to flash a device using instructions written in a XML file" & vbCrLf & strParam & vbCrLf & "that does not exist", MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, "Error")
                                     ' Result files are written before exiting, so a calling tool
                                     ' sees the failure even though no job ran.
                                     Dim ExitCode As Integer = ProgrammingConstants.ProcessingFailed
@@ -132,7 +137,7 @@ Namespace My
                                 StartupModule.ServerAddress = s.Substring("-VARIABLELIST".Length, s.Length - "-VARIABLELIST".Length)
 
                                 If Not IO.File.Exists(StartupModule.ServerAddress) Then
-                                    MsgBox(My.Application.Info.AssemblyName & " was given a dictionary file" & vbCrLf & StartupModule.ServerAddress & vbCrLf & "that does not exist", MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Error")
+                                    MsgBox(My.Application.Info.AssemblyName & " was given a dictionary file" & vbCrLf & StartupModule.ServerAddress & vbCrLf & "that does not exist", MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, "Error")
                                     Dim ExitCode As Integer = ProgrammingConstants.ConfigurationError
                                     PublishResults(strParam, ExitCode)
                                     Environment.Exit(ExitCode)
@@ -169,12 +174,12 @@ Namespace My
 
             ' Mi scarico da qua, gestione app asincrona unless a load error 
 
-            ConfigLocations.ProgramManager = New TalvaLor.Programming(DialogTexts.CanChannel, DialogTexts.KLine, StartupModule.LanguageCode, StartupModule.Ip.Item(0).ECTCommObj, StartupModule.SharedData, StartupModule.RemoteDeviceManager)
+            ConfigLocations.ProgramManager = New TalvaLor.Programming(DialogTexts.AppMenuFile, DialogTexts.CommonMenuFile, StartupModule.LanguageCode, StartupModule.ServerNodes.Item(0).ECTCommObj, StartupModule.SharedData, StartupModule.RemoteDeviceManager)
 
             StartupModule.ApplyEnabledState()
             If StartupModule.SilentMode = False Then
                 MemoryInterfaceStore.IsBusy = True
-                Call MemoryInterfaceStore.ExportPage(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.strParamsFile, "MemoryInterface", "CurrentPage", False))
+                Call MemoryInterfaceStore.ExportPage(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, "MemoryInterface", "CurrentPage", False))
             Else
                 ' The temporary copy named here is deleted again at the end of PublishResults.
                 StartupModule.DeviceIdentifier = System.IO.Path.GetTempFileName
@@ -183,7 +188,7 @@ Namespace My
                         System.IO.File.Delete(StartupModule.DeviceIdentifier)
                     Catch ex As Exception
                         CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
-                        MsgBox(My.Application.Info.AssemblyName & " failed to handle (1) the temporary file " & vbCrLf & StartupModule.DeviceIdentifier, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Error")
+                        MsgBox(My.Application.Info.AssemblyName & " failed to handle (1) the temporary file " & vbCrLf & StartupModule.DeviceIdentifier, MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, "Error")
                         Dim ExitCode As Integer = ProgrammingConstants.OperationAborted
                         Environment.Exit(ExitCode)
                     End Try
@@ -197,7 +202,7 @@ Namespace My
                 Dim myMessage As String = ""
                 ' It starts True, so results are published by default.
                 Dim myPublishOutput As Boolean = True ' at least it will go into error state
-                Dim myErrorFlag As Integer = ProgrammingConstants.RunAssignments(My.Forms.frmMDI, myMessage, myPublishOutput)
+                Dim myErrorFlag As Integer = ProgrammingConstants.RunAssignments(frmMDI, myMessage, myPublishOutput)
                 If myPublishOutput Then
                     PublishResults(strParam, myErrorFlag, myMessage)
                 End If
@@ -209,7 +214,7 @@ Namespace My
             End If
 
             ' Patch to fix issue that window isn't correctly setted visibile and loaded at startup... only workaround founded yet
-            My.Forms.frmMDI.GetStartupTimer().Enabled = True
+            frmMDI.MainTime.Enabled = True
 
         End Sub
 #End Region
@@ -269,10 +274,10 @@ Namespace My
             Try
                 If Not ECTSCLibrary.Efinet.PublishResultTxt(PublishTargetsCurrDir, PublishTargetsLogDir, MyRes, 0) Then
                     ' errore in scrittura
-                    MsgBox(My.Application.Info.AssemblyName & vbNewLine & "Can't write 'Result.txt'. Check access rights.", MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Error")
+                    MsgBox(My.Application.Info.AssemblyName & vbNewLine & "Can't write 'Result.txt'. Check access rights.", MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, "Error")
                 End If
             Catch ex As Exception
-                MsgBox(My.Application.Info.AssemblyName & vbNewLine & "Can't write 'Result.txt'. Check access rights.", MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Error")
+                MsgBox(My.Application.Info.AssemblyName & vbNewLine & "Can't write 'Result.txt'. Check access rights.", MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, "Error")
             End Try
 
             Try
@@ -280,10 +285,10 @@ Namespace My
                 If Not ECTSCLibrary.Efinet.PublishDataTxt(MessageToOutput, DataTable, PublishTargetsCurrDir,
                                                           PublishTargetsLogDir, 0) Then
                     ' errore in publish
-                    MsgBox(My.Application.Info.AssemblyName & vbNewLine & "Can't write 'Data.txt'. Check access rights.", MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Error")
+                    MsgBox(My.Application.Info.AssemblyName & vbNewLine & "Can't write 'Data.txt'. Check access rights.", MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, "Error")
                 End If
             Catch ex As Exception
-                MsgBox(My.Application.Info.AssemblyName & vbNewLine & "Can't write 'Data.txt'. Check access rights.", MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Error")
+                MsgBox(My.Application.Info.AssemblyName & vbNewLine & "Can't write 'Data.txt'. Check access rights.", MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, "Error")
             End Try
             ' File.Exists returns False for Nothing or an empty path, so nothing is deleted when
             ' no temporary copy was made.
@@ -291,7 +296,7 @@ Namespace My
                 Try
                     System.IO.File.Delete(StartupModule.DeviceIdentifier)
                 Catch ex As Exception
-                    MsgBox(My.Application.Info.AssemblyName & " failed to handle (2) the temporary file " & vbCrLf & StartupModule.DeviceIdentifier, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Error")
+                    MsgBox(My.Application.Info.AssemblyName & " failed to handle (2) the temporary file " & vbCrLf & StartupModule.DeviceIdentifier, MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, "Error")
                 End Try
             End If
 
@@ -347,14 +352,14 @@ Namespace My
             For Each oForm As Form In Application.OpenForms
                 ' The form name is compared case-insensitively.
                 If oForm.Name.ToUpper = "frmMDI".ToUpper Then
-                    My.Forms.frmMDI.Enabled = True
+                    frmMDI.Enabled = True
                     ' TopMost is set and then cleared, with messages pumped in between, to bring
                     ' the window to the front without keeping it above others.
-                    My.Forms.frmMDI.TopMost = True
+                    frmMDI.TopMost = True
                     Application.DoEvents()
-                    My.Forms.frmMDI.TopMost = False
-                    If My.Forms.frmMDI.MainPanel.Controls.Count > 0 Then
-                        My.Forms.frmMDI.MainPanel.Controls(0).Enabled = True
+                    frmMDI.TopMost = False
+                    If frmMDI.MainPanel.Controls.Count > 0 Then
+                        frmMDI.MainPanel.Controls(0).Enabled = True
                         Application.DoEvents()
                     End If
                     ' End follows right after, so CloseAndExit is called here explicitly to
@@ -375,7 +380,7 @@ Namespace My
             If MainFormController._isDeviceMode Then
                 ' chiudo la comunicazione con il nodo
                 ' Bisogna renderla asincrona
-                StartupModule.Ip.Item(0).CloseCommunicationWithTheNode()
+                StartupModule.ServerNodes.Item(0).CloseCommunicationWithTheNode()
             End If
 
             ' Moving from state 3 to 4 makes this notification happen once.
@@ -416,7 +421,7 @@ Namespace My
 
             Dim d As TalvaLor.ECTServerNode
             ' Every entry in Ip is disposed, not just the first one used for communication.
-            For Each d In StartupModule.Ip
+            For Each d In StartupModule.ServerNodes
                 d.Dispose()
             Next
 

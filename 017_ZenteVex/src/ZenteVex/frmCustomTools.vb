@@ -36,7 +36,7 @@ Partial Public Class frmCustomTools
         FullDevicePath = EFIDbModule.Trasforma_CallerName(id_menu)
 
         ImpostaFrmCustomTools()
-        Carico_lingua_form(DialogTexts.CurrentEnvironmentCodeMenu, StartupModule.LanguageCode, Me, Me.Name, False)
+        Carico_lingua_form(DialogTexts.AppMenuFile, StartupModule.LanguageCode, Me, Me.Name, False)
 
         AppForms.AppContext.MainFormContainer.frmMDI.Title.Text = DeviceGridHelper.GetLocalizedMenuText("frmMainMenu", id_menu, Nothing)
 
@@ -45,7 +45,7 @@ Partial Public Class frmCustomTools
     End Sub
 
     Public Sub ChiusuraControllo()
-        AppForms.AppContext.MainFormContainer.frmMDI.FileSystemWatcher1.EnableRaisingEvents = False
+        AppForms.AppContext.MainFormContainer.frmMDI.MyFileSystemWatcher.EnableRaisingEvents = False
 
         ' Old settings are cleared first, so nothing is stored when no row is selected.
         ProgrammingConstants.ClearSettings(FullDevicePath, "Device")
@@ -58,14 +58,14 @@ Partial Public Class frmCustomTools
             Dim DeviceIndex As Integer = StartupModule.SharedData.GetDevice_Index(DeviceMainFullPath)
 
             ' The stored device is what SelectRowByValue selects again on the next load.
-            ConfigLocations.SetDeviceIndex(FullDevicePath, "Device", DeviceMainFullPath, DeviceIndex)
+            ConfigLocations.ResetCallbackMenuBack(FullDevicePath, "Device", DeviceMainFullPath, DeviceIndex)
         End If
 
         ListaDevice.Enabled = False
         MyTimer.Enabled = False
 
-        If AppForms.AppContext.MainFormContainer.frmMDI.MemViewToolStripMenuItem.Enabled = False Then
-            AppForms.AppContext.MainFormContainer.frmMDI.MemViewToolStripMenuItem.Enabled = True
+        If AppForms.AppContext.MainFormContainer.frmMDI.MainBarLayout.Enabled = False Then
+            AppForms.AppContext.MainFormContainer.frmMDI.MainBarLayout.Enabled = True
         End If
         RaiseEvent CloseMe()
     End Sub
@@ -205,7 +205,7 @@ Partial Public Class frmCustomTools
             Dim DeviceMultiDeviceFullPath As String = StartupModule.SharedData.GetDeviceFileFullPathWithMultiDeviceIDIFRequired(ListaDevice, currentRow)
             ' The selection is stored before the tool starts, using the path with its multi-device
             ' ID.
-            ConfigLocations.SetDeviceIndex(FullDevicePath, "Device", DeviceMultiDeviceFullPath, DeviceIndex)
+            ConfigLocations.ResetCallbackMenuBack(FullDevicePath, "Device", DeviceMultiDeviceFullPath, DeviceIndex)
 
             ' The panel, the main bar and the timer stay off until ExecProcess returns.
             Me.Enabled = False
@@ -385,7 +385,7 @@ Partial Public Class frmCustomTools
         ' by that code are ignored here instead of starting a second refresh.
         If Not ListaDevice.Enabled Then Exit Sub
         AggiornaSettaggiDevicefrmCustomTools()
-        ConnectionManager.SortDataGridView(ListaDevice)
+        ConnectionManager.GenericControlEnableColumnListWithSortButton(ListaDevice)
     End Sub
 #End Region
 
