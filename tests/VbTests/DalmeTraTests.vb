@@ -15,12 +15,12 @@ Public Class DalmeTraStart
 
     Public Sub New()
         Dim source As String = Path.Combine(AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data")
-        Dim link As String = Path.Combine(source, "User")
+        Dim links As String() = {Path.Combine(source, "User"), Path.Combine(source, "templates")}
         For Each dir As String In Directory.GetDirectories(source, "*", SearchOption.AllDirectories)
-            If Not dir.StartsWith(link) Then Directory.CreateDirectory(dir.Replace(source, DataDir))
+            If Not links.Any(Function(l) dir.StartsWith(l)) Then Directory.CreateDirectory(dir.Replace(source, DataDir))
         Next
         For Each file As String In Directory.GetFiles(source, "*", SearchOption.AllDirectories)
-            If Not file.StartsWith(link) Then System.IO.File.Copy(file, file.Replace(source, DataDir))
+            If Not links.Any(Function(l) file.StartsWith(l)) Then System.IO.File.Copy(file, file.Replace(source, DataDir))
         Next
         Process.Start("ln", "-s USER """ & Path.Combine(DataDir, "User") & """").WaitForExit()
         Environment.CurrentDirectory = DataDir
