@@ -30,6 +30,8 @@ Public Class DalmeTraStart
         EvneZa.CaricaFileMenu("DalmeTra", CalibrationEditor.ApplicationModule.SettingsDataSet)
         EvneZa.CaricaFileMenu("MelsaVik", CalibrationEditor.ApplicationModule.CalibrationDataSet)
         CalibrationEditor.ApplicationModule.SharedData = New EvmeLor
+        ' The profile shipped in the data folder (the registry's may name another test's).
+        FileChangeNotifier.AppSettingsKeys.UserName = "DEFAULT"
         CalibrationEditor.ApplicationModule.InitializeImages()
         CalibrationEditor.ApplicationModule.ResetCalibrationState()
         ReDim AppState.CalibrationGlobals.Calibrations(0)
