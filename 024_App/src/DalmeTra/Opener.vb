@@ -13,7 +13,7 @@ Public Class Opener
     Private ReadOnly fromFile As New RadioButton With {.Checked = True, .AutoSize = True}
     Private ReadOnly fromEcu As New RadioButton With {.AutoSize = True}
     Private ReadOnly tableNumber As New NumericUpDown With {.Minimum = 1, .Maximum = 255, .Value = 1, .Width = 60}
-    Private ReadOnly okButton As New Button With {.DialogResult = DialogResult.OK}
+    Private WithEvents okButton As New Button With {.DialogResult = DialogResult.OK}
     Private ReadOnly cancelButton As New Button With {.DialogResult = DialogResult.Cancel}
     Private ReadOnly deviceIndexes As New List(Of Integer)
 
@@ -61,21 +61,29 @@ Public Class Opener
         If deviceList.SelectedIndex < 0 AndAlso deviceList.Items.Count > 0 Then deviceList.SelectedIndex = 0
     End Sub
 
+    Private opened As Boolean
+
+    ''' <summary>The calibration is opened while this dialog is still up (hidden), so the file dialog shows over the editor.</summary>
+    Private Sub okButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles okButton.Click
+        If deviceList.SelectedIndex < 0 Then Exit Sub
+        Hide()
+        With Calibrations(windowIndex)
+            .Device_selezionato_fullPathDeviceName = .CalibECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(deviceIndexes(deviceList.SelectedIndex))
+            If fromEcu.Checked Then
+                .BasicCalibrationInfo.TabelType = 1
+                CalibrationFiles.CalibrationLoader.LoadDeviceCalibrationTable(windowIndex, CInt(tableNumber.Value))
+                opened = True
+            Else
+                .BasicCalibrationInfo.TabelType = 0
+                opened = CalibrationFiles.CalibrationLoader.OpenCalibrationFile(windowIndex, "", False)
+            End If
+        End With
+    End Sub
+
+    ''' <summary>A window left without a calibration (cancelled or not opened) is closed again.</summary>
     Protected Overrides Sub OnFormClosed(ByVal e As FormClosedEventArgs)
         MyBase.OnFormClosed(e)
-        If DialogResult = DialogResult.OK AndAlso deviceList.SelectedIndex >= 0 Then
-            With Calibrations(windowIndex)
-                .Device_selezionato_fullPathDeviceName = .CalibECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(deviceIndexes(deviceList.SelectedIndex))
-                If fromEcu.Checked Then
-                    .BasicCalibrationInfo.TabelType = 1
-                    CalibrationFiles.CalibrationLoader.LoadDeviceCalibrationTable(windowIndex, CInt(tableNumber.Value))
-                    Exit Sub
-                End If
-                .BasicCalibrationInfo.TabelType = 0
-            End With
-            If CalibrationFiles.CalibrationLoader.OpenCalibrationFile(windowIndex, "", False) Then Exit Sub
-        End If
-        CalibrationEditor2.CalibrationFormHelper.CloseCalibrationEditor(windowIndex)
+        If Not opened Then CalibrationEditor2.CalibrationFormHelper.CloseCalibrationEditor(windowIndex)
     End Sub
 End Class
 End Namespace
