@@ -187,6 +187,14 @@ Public Class SyneBex
         PORTA_SERIALE = 102
         PC_BLOCCATO = 103
         SOFTDOG = 104
+        ' Reasons of the permission-key reading that the calibration editor reports.
+        COMUNICAZIONE_OK = 1
+        INDECISO = 110
+        CANCELLATO_DAUTENTE = 111
+        NESSUNA_USB_KEY = 112
+        USB_KEY_NON_LEGGIBILE = 113
+        AUTORIZZAZIONE_INVALIDA = 114
+        ERRORE_AUTORIZZAZIONE = 115
     End Enum
 
     ''' <summary>
