@@ -164,7 +164,7 @@ Namespace ApplicationRuntime
         Public Sub StopCommunication()
             Dim cKey As String
             Dim savePollingEnabled As Boolean
-            If SharedState.IsGridVisible = False Then Exit Sub
+            If MelriZaCommonModule.IsGridVisible = False Then Exit Sub
             '
             savePollingEnabled = AppContext.AppContext.IsPollingEnabled
             AppContext.AppContext.IsPollingEnabled = False
@@ -177,7 +177,7 @@ Namespace ApplicationRuntime
 
             AppContext.AppContext.MainForm.AlarmCommand.Enabled = False
 
-            SharedState.IsGridVisible = False
+            MelriZaCommonModule.IsGridVisible = False
             '
             AppContext.AppContext.Devices(0).CloseCommunicationWithTheNode()
             ' Resetting every static table start forces it to be fetched again on the next
@@ -211,7 +211,7 @@ Namespace ApplicationRuntime
                 For Each key In AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Keys
                     enabledDevices.Add(key, False)
                 Next
-                For Each windowControls In SharedState.ControlCache.Values
+                For Each windowControls In MelriZaCommonModule.ControlCache.Values
                     For Each control In windowControls.Values
                         If control.AbilitatoAllaComunicazione Then enabledDevices(control.DbMisBasePuro_get()) = True
                     Next
@@ -233,13 +233,13 @@ Namespace ApplicationRuntime
             If newAddress.IsOK() Then
                 AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(deviceKey).StaticTableStartAddress = CType(newAddress.Clone(), AddressS)
                 If Not (newAddress.ReadOnlyAddressValue() = previousAddress) Then
-                    For i = 0 To UBound(SharedState.FormStates)
-                        If SharedState.FormStates(i).Loaded Then SharedState.ItemControllers(i).ReadAllControls(deviceKey, False)
+                    For i = 0 To UBound(MelriZaCommonModule.FormStates)
+                        If MelriZaCommonModule.FormStates(i).Loaded Then MelriZaCommonModule.ItemControllers(i).ReadAllControls(deviceKey, False)
                     Next
                 Else
-                    For i = 0 To UBound(SharedState.FormStates)
-                        If SharedState.FormStates(i).Loaded Then
-                            If Not SharedState.ItemControllers(i).AllControlsValid(deviceKey) Then SharedState.ItemControllers(i).ReadAllControls(deviceKey, True)
+                    For i = 0 To UBound(MelriZaCommonModule.FormStates)
+                        If MelriZaCommonModule.FormStates(i).Loaded Then
+                            If Not MelriZaCommonModule.ItemControllers(i).AllControlsValid(deviceKey) Then MelriZaCommonModule.ItemControllers(i).ReadAllControls(deviceKey, True)
                         End If
                     Next
                 End If
@@ -264,14 +264,14 @@ Namespace ApplicationRuntime
             Else
                 ' Static tables are rechecked every TimeoutTicks. The server link is checked every
                 ' CreatedTicks, and that check is skipped while LeftBound is 10.
-                If My.Computer.Clock.TickCount - SharedState.ElapsedTicks > SharedState.TimeoutTicks Then
+                If My.Computer.Clock.TickCount - MelriZaCommonModule.ElapsedTicks > MelriZaCommonModule.TimeoutTicks Then
                     RefreshDevicesNeedingMap()
-                    SharedState.ElapsedTicks = My.Computer.Clock.TickCount
+                    MelriZaCommonModule.ElapsedTicks = My.Computer.Clock.TickCount
                     CalibrationTools.NotifyLoadedDevices()
                 End If
-                If My.Computer.Clock.TickCount - SharedState.LastConnectionCheckTicks > SharedState.CreatedTicks Then
+                If My.Computer.Clock.TickCount - MelriZaCommonModule.LastConnectionCheckTicks > MelriZaCommonModule.CreatedTicks Then
                     CommonModuleAC.ValutoSeInibireStandBy()
-                    If Not (SharedState.LeftBound = 10) Then
+                    If Not (MelriZaCommonModule.LeftBound = 10) Then
                         ' When the server no longer answers, communication is stopped and state 4
                         ' is shown. When it answers, permissions are refreshed and state 1 is
                         ' shown.
@@ -287,7 +287,7 @@ Namespace ApplicationRuntime
                             AppContext.AppContext.RefreshConnectionState()
                         End If
                     End If
-                    SharedState.LastConnectionCheckTicks = My.Computer.Clock.TickCount
+                    MelriZaCommonModule.LastConnectionCheckTicks = My.Computer.Clock.TickCount
                     CalibrationTools.NotifyLoadedDevices()
                 End If
                 ' One timestamp is taken before the read and shared by all three logs.
@@ -295,7 +295,7 @@ Namespace ApplicationRuntime
                 ' Channels are read only in learning mode or while alarms are running or being
                 ' configured.
                 If IsLearningMode Or (AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Or AppContext.AppContext.AlarmManager.AlarmIsBeingConfigured) Then
-                    If Not CalibrationTools.IsLocked And Not SharedState.IsFormPending Then
+                    If Not CalibrationTools.IsLocked And Not MelriZaCommonModule.IsFormPending Then
                         ' Both flags are cleared before the read, so RunUpdateCycle runs at most
                         ' once per tick. In async mode it also waits until the worker is idle.
                         IsUpdateInProgress = False
@@ -422,24 +422,24 @@ Namespace ApplicationRuntime
             Dim loadedPot As MelriZa.Controllo_tipo_potenziometro
             Dim control As CtrlWinClass
 
-            For Each windowControls As Dictionary(Of Integer, CtrlWinClass) In SharedState.ControlCache.Values
+            For Each windowControls As Dictionary(Of Integer, CtrlWinClass) In MelriZaCommonModule.ControlCache.Values
                 For Each control In windowControls.Values
                     windowIndex = control.windowindex
-                    If SharedState.ItemControllers(windowIndex).TabName = "" Or SharedState.ItemControllers(windowIndex).TabName = ActiveWindowProvider.GetActiveTabName() Or SharedState.ItemControllers(windowIndex).TabName = MainWindowModule.GetHiddenTabName() Or (AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Or AppContext.AppContext.AlarmManager.AlarmIsBeingConfigured) Or LogService.IsContinuousLogging And SharedState.FormStates(windowIndex).LogEnable And Not SharedState.ItemControllers(windowIndex).IsFlagged Or LogService.IsTriggerLogging And SharedState.FormStates(windowIndex).LogEnable And SharedState.ItemControllers(windowIndex).IsFlagged Or ForceRefresh Then
+                    If MelriZaCommonModule.ItemControllers(windowIndex).TabName = "" Or MelriZaCommonModule.ItemControllers(windowIndex).TabName = ActiveWindowProvider.GetActiveTabName() Or MelriZaCommonModule.ItemControllers(windowIndex).TabName = MainWindowModule.GetHiddenTabName() Or (AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Or AppContext.AppContext.AlarmManager.AlarmIsBeingConfigured) Or LogService.IsContinuousLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable And Not MelriZaCommonModule.ItemControllers(windowIndex).IsFlagged Or LogService.IsTriggerLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable And MelriZaCommonModule.ItemControllers(windowIndex).IsFlagged Or ForceRefresh Then
                         deviceName = control.DbMisBasePuro_get()
                         ' deviceName is set above even when the device is not planned, so the
                         ' reference-channel reads below use this control's device.
                         If plan.ContainsKey(control.DbMisBasePuro_get()) And control.AbilitatoAllaComunicazione Then
-                            If SharedState.ItemControllers(windowIndex).IsEntryActive(control.CommIdListIndex) Then
+                            If MelriZaCommonModule.ItemControllers(windowIndex).IsEntryActive(control.CommIdListIndex) Then
                                 ' Controls whose resolved size is zero are skipped, except types
                                 ' 104 and 105. Those are calibration arrays and are refreshed
                                 ' through refreshdacentralina further down.
-                                If control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible) > 0 Or control.tipo = 104 Or control.tipo = 105 Then
+                                If control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) > 0 Or control.tipo = 104 Or control.tipo = 105 Then
                                     If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(control.DbMisBasePuro_get()).StaticTableStartAddress.IsOK() Then
                                         If plan(control.DbMisBasePuro_get()).IsReady Then
                                             Select Case control.tipo
                                                 Case 104, 105
-                                                    SharedState.ItemControllers(windowIndex).HidePlaceholder(control)
+                                                    MelriZaCommonModule.ItemControllers(windowIndex).HidePlaceholder(control)
                                                 Case Else
                                                     ' Only controls that BuildReadPlan picked for this
                                                     ' round are decoded. The others keep their last
@@ -458,23 +458,23 @@ Namespace ApplicationRuntime
                                                             ' It keeps only the hex text, in the order the bytes
                                                             ' were read, without the device byte order.
                                                             If control.CustomConversionANDType = 1024 Then
-                                                                readOk = TryGetDeviceBuffer(plan, buffer, deviceName, control.VarAddressAndSize.VarSource.FullAddressProperty(SharedState.IsGridVisible).ReadOnlyAddressValue(), control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), data)
+                                                                readOk = TryGetDeviceBuffer(plan, buffer, deviceName, control.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), data)
                                                                 If readOk Then
                                                                     lsbFirst = False
-                                                                    control.DatoHex_Originale = StringModule.FromOneBasedByteArrayToHexString(control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), lsbFirst, data)
+                                                                    control.DatoHex_Originale = StringModule.FromOneBasedByteArrayToHexString(control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), lsbFirst, data)
                                                                     control.DatoHex_Interpretato = control.DatoHex_Originale
                                                                     control.Rappresentabile = True
                                                                     MarkChannelRead(control, True)
-                                                                    SharedState.ItemControllers(windowIndex).HidePlaceholder(control)
+                                                                    MelriZaCommonModule.ItemControllers(windowIndex).HidePlaceholder(control)
                                                                 Else
                                                                     MarkChannelRead(control, False)
                                                                     AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(control.DbMisBasePuro_get()).DevIDVar_AllMyChannelsAreWorking = False
                                                                     AllChannelsWorking = False
-                                                                    SharedState.ItemControllers(windowIndex).OnControlChanged(control)
+                                                                    MelriZaCommonModule.ItemControllers(windowIndex).OnControlChanged(control)
                                                                 End If
                                                             Else
                                                                 If control.tipo <> 13 Then
-                                                                    readOk = TryGetDeviceBuffer(plan, buffer, deviceName, control.VarAddressAndSize.VarSource.FullAddressProperty(SharedState.IsGridVisible).ReadOnlyAddressValue(), control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), data)
+                                                                    readOk = TryGetDeviceBuffer(plan, buffer, deviceName, control.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), data)
                                                                     If readOk Then
                                                                         ' 1280 keeps the hex in the device byte order
                                                                         ' (LSBMSB). 512 and 768 also parse that hex into the
@@ -483,14 +483,14 @@ Namespace ApplicationRuntime
                                                                         ' conversion decodes a number.
                                                                         Select Case control.CustomConversionANDType
                                                                             Case 1280
-                                                                                control.DatoHex_Originale = StringModule.FromOneBasedByteArrayToHexString(control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(control.DbMisBasePuro_get()).LSBMSB, data)
+                                                                                control.DatoHex_Originale = StringModule.FromOneBasedByteArrayToHexString(control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(control.DbMisBasePuro_get()).LSBMSB, data)
                                                                                 control.DatoHex_Interpretato = control.DatoHex_Originale
                                                                                 control.Valore_ULONG_DaDevice = 0
                                                                                 control.Valore_FLOAT_DaDevice = 0
                                                                                 control.Rappresentabile = True
                                                                                 MarkChannelRead(control, True)
                                                                             Case 512, 768
-                                                                                control.DatoHex_Originale = StringModule.FromOneBasedByteArrayToHexString(control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), False, data)
+                                                                                control.DatoHex_Originale = StringModule.FromOneBasedByteArrayToHexString(control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), False, data)
                                                                                 control.DatoHex_Interpretato = control.DatoHex_Originale
                                                                                 Try
                                                                                     control.Valore_ULONG_DaDevice = StringModule.ValEsa("0x" & control.DatoHex_Originale)
@@ -502,7 +502,7 @@ Namespace ApplicationRuntime
                                                                                 control.Rappresentabile = True
                                                                                 MarkChannelRead(control, True)
                                                                             Case 1024
-                                                                                control.DatoHex_Originale = StringModule.FromOneBasedByteArrayToHexString(control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), False, data)
+                                                                                control.DatoHex_Originale = StringModule.FromOneBasedByteArrayToHexString(control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), False, data)
                                                                                 control.DatoHex_Interpretato = control.DatoHex_Originale
                                                                                 control.Valore_ULONG_DaDevice = 0
                                                                                 control.Valore_FLOAT_DaDevice = 0
@@ -514,17 +514,17 @@ Namespace ApplicationRuntime
                                                                                 ' hex text are taken without the byte order.
                                                                                 If control.DtbELFVarType = 3 Then
                                                                                     floatValue = 0
-                                                                                    rawValue = AppContext.AppContext.Devices(0).ECTCommObj.GeneralReadDataFromBuffer(data, control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), False, isRepresentable)
-                                                                                    floatValue = MathModule.GeneralReadFloatDataFromBuffer(data, control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(control.DbMisBasePuro_get()).LSBMSB, isRepresentable)
-                                                                                    control.DatoHex_Originale = StringModule.FromOneBasedByteArrayToHexString(control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), False, data)
+                                                                                    rawValue = AppContext.AppContext.Devices(0).ECTCommObj.GeneralReadDataFromBuffer(data, control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), False, isRepresentable)
+                                                                                    floatValue = MathModule.GeneralReadFloatDataFromBuffer(data, control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(control.DbMisBasePuro_get()).LSBMSB, isRepresentable)
+                                                                                    control.DatoHex_Originale = StringModule.FromOneBasedByteArrayToHexString(control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), False, data)
                                                                                     control.DatoHex_Interpretato = control.DatoHex_Originale
                                                                                     control.Valore_ULONG_DaDevice = rawValue
                                                                                     control.Valore_FLOAT_DaDevice = floatValue
                                                                                     control.Rappresentabile = isRepresentable
                                                                                     MarkChannelRead(control, True)
                                                                                 Else
-                                                                                    rawValue = AppContext.AppContext.Devices(0).ECTCommObj.GeneralReadDataFromBuffer(data, control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(control.DbMisBasePuro_get()).LSBMSB, isRepresentable)
-                                                                                    control.DatoHex_Originale = StringModule.FromOneBasedByteArrayToHexString(control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(control.DbMisBasePuro_get()).LSBMSB, data)
+                                                                                    rawValue = AppContext.AppContext.Devices(0).ECTCommObj.GeneralReadDataFromBuffer(data, control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(control.DbMisBasePuro_get()).LSBMSB, isRepresentable)
+                                                                                    control.DatoHex_Originale = StringModule.FromOneBasedByteArrayToHexString(control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(control.DbMisBasePuro_get()).LSBMSB, data)
                                                                                     control.DatoHex_Interpretato = control.DatoHex_Originale
                                                                                     control.Valore_ULONG_DaDevice = rawValue
                                                                                     control.Valore_FLOAT_DaDevice = 0
@@ -537,11 +537,11 @@ Namespace ApplicationRuntime
                                                                         ' missing buffer or missing read parameters zero the
                                                                         ' channel and do not fail the control.
                                                                         If control.tipo = 6 Then
-                                                                            pot = SharedState.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, potFound)
+                                                                            pot = MelriZaCommonModule.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, potFound)
                                                                             If potFound Then
                                                                                 refAddress = New AddressS
                                                                                 If pot.BreakPoint1_ReferenceChannel.TemporaryChannelID <> "" Then
-                                                                                    If pot.BreakPoint1_ReferenceChannel.GetParametriPerLettura(SharedState.IsGridVisible, refAddress, refSize, refFlag) Then
+                                                                                    If pot.BreakPoint1_ReferenceChannel.GetParametriPerLettura(MelriZaCommonModule.IsGridVisible, refAddress, refSize, refFlag) Then
                                                                                         If TryGetDeviceBuffer(plan, buffer, deviceName, refAddress.ReadOnlyAddressValue(), refSize, data) Then
                                                                                             pot.BreakPoint1_ReferenceChannel.AssegnaValoreDaBuffer(data)
                                                                                         Else
@@ -552,7 +552,7 @@ Namespace ApplicationRuntime
                                                                                     End If
                                                                                 End If
                                                                                 If pot.BreakPoint2_ReferenceChannel.TemporaryChannelID <> "" Then
-                                                                                    If pot.BreakPoint2_ReferenceChannel.GetParametriPerLettura(SharedState.IsGridVisible, refAddress, refSize, refFlag) Then
+                                                                                    If pot.BreakPoint2_ReferenceChannel.GetParametriPerLettura(MelriZaCommonModule.IsGridVisible, refAddress, refSize, refFlag) Then
                                                                                         If TryGetDeviceBuffer(plan, buffer, deviceName, refAddress.ReadOnlyAddressValue(), refSize, data) Then
                                                                                             pot.BreakPoint2_ReferenceChannel.AssegnaValoreDaBuffer(data)
                                                                                         Else
@@ -563,7 +563,7 @@ Namespace ApplicationRuntime
                                                                                     End If
                                                                                 End If
                                                                                 If pot.BreakPoint3_ReferenceChannel.TemporaryChannelID <> "" Then
-                                                                                    If pot.BreakPoint3_ReferenceChannel.GetParametriPerLettura(SharedState.IsGridVisible, refAddress, refSize, refFlag) Then
+                                                                                    If pot.BreakPoint3_ReferenceChannel.GetParametriPerLettura(MelriZaCommonModule.IsGridVisible, refAddress, refSize, refFlag) Then
                                                                                         If TryGetDeviceBuffer(plan, buffer, deviceName, refAddress.ReadOnlyAddressValue(), refSize, data) Then
                                                                                             pot.BreakPoint3_ReferenceChannel.AssegnaValoreDaBuffer(data)
                                                                                         Else
@@ -575,54 +575,54 @@ Namespace ApplicationRuntime
                                                                                 End If
                                                                             End If
                                                                         End If
-                                                                        SharedState.ItemControllers(windowIndex).HidePlaceholder(control)
+                                                                        MelriZaCommonModule.ItemControllers(windowIndex).HidePlaceholder(control)
                                                                     Else
                                                                         MarkChannelRead(control, False)
                                                                         AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(control.DbMisBasePuro_get()).DevIDVar_AllMyChannelsAreWorking = False
                                                                         AllChannelsWorking = False
-                                                                        SharedState.ItemControllers(windowIndex).OnControlChanged(control)
+                                                                        MelriZaCommonModule.ItemControllers(windowIndex).OnControlChanged(control)
                                                                     End If
                                                                 Else
-                                                                    readOk = TryGetDeviceBuffer(plan, buffer, deviceName, control.VarAddressAndSize.VarSource.FullAddressProperty(SharedState.IsGridVisible).ReadOnlyAddressValue(), control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), data)
+                                                                    readOk = TryGetDeviceBuffer(plan, buffer, deviceName, control.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), data)
                                                                     If readOk Then
                                                                         swapBytes = False
-                                                                        hexText = StringModule.FromOneBasedByteArrayToHexString(CShort(control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible)), swapBytes, data)
+                                                                        hexText = StringModule.FromOneBasedByteArrayToHexString(CShort(control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)), swapBytes, data)
                                                                         control.Rappresentabile = True
                                                                         MarkChannelRead(control, True)
                                                                         control.DatoHex_Originale = hexText
                                                                         control.DatoHex_Interpretato = control.DatoHex_Originale
-                                                                        SharedState.ItemControllers(windowIndex).HidePlaceholder(control)
+                                                                        MelriZaCommonModule.ItemControllers(windowIndex).HidePlaceholder(control)
                                                                     Else
                                                                         control.DatoHex_Originale = "0"
                                                                         control.DatoHex_Interpretato = "0"
                                                                         MarkChannelRead(control, False)
                                                                         AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(control.DbMisBasePuro_get()).DevIDVar_AllMyChannelsAreWorking = False
                                                                         AllChannelsWorking = False
-                                                                        SharedState.ItemControllers(windowIndex).OnControlChanged(control)
+                                                                        MelriZaCommonModule.ItemControllers(windowIndex).OnControlChanged(control)
                                                                     End If
                                                                 End If
                                                             End If
                                                         Else
                                                             If control.tipo = 11 Then
-                                                                readOk = TryGetDeviceBuffer(plan, buffer, deviceName, control.VarAddressAndSize.VarSource.FullAddressProperty(SharedState.IsGridVisible).ReadOnlyAddressValue(), control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), data)
+                                                                readOk = TryGetDeviceBuffer(plan, buffer, deviceName, control.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), data)
                                                                 If readOk Then
                                                                     Select Case control.CustomConversionANDType
                                                                         Case 1280
-                                                                            control.DatoHex_Originale = StringModule.FromOneBasedByteArrayToHexString(control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(control.DbMisBasePuro_get()).LSBMSB, data)
+                                                                            control.DatoHex_Originale = StringModule.FromOneBasedByteArrayToHexString(control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(control.DbMisBasePuro_get()).LSBMSB, data)
                                                                             control.DatoHex_Interpretato = control.DatoHex_Originale
                                                                             control.Valore_ULONG_DaDevice = 0
                                                                             control.Valore_FLOAT_DaDevice = 0
                                                                             control.Rappresentabile = True
                                                                             MarkChannelRead(control, True)
                                                                         Case 512, 768
-                                                                            control.DatoHex_Originale = StringModule.FromOneBasedByteArrayToHexString(control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), False, data)
+                                                                            control.DatoHex_Originale = StringModule.FromOneBasedByteArrayToHexString(control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), False, data)
                                                                             control.DatoHex_Interpretato = control.DatoHex_Originale
                                                                             control.Valore_ULONG_DaDevice = 0
                                                                             control.Valore_FLOAT_DaDevice = 0
                                                                             control.Rappresentabile = True
                                                                             MarkChannelRead(control, True)
                                                                         Case 1024
-                                                                            control.DatoHex_Originale = StringModule.FromOneBasedByteArrayToHexString(control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), False, data)
+                                                                            control.DatoHex_Originale = StringModule.FromOneBasedByteArrayToHexString(control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), False, data)
                                                                             control.DatoHex_Interpretato = control.DatoHex_Originale
                                                                             control.Valore_ULONG_DaDevice = 0
                                                                             control.Valore_FLOAT_DaDevice = 0
@@ -631,17 +631,17 @@ Namespace ApplicationRuntime
                                                                         Case Else
                                                                             If control.DtbELFVarType = 3 Then
                                                                                 textFloatValue = 0
-                                                                                rawValue = AppContext.AppContext.Devices(0).ECTCommObj.GeneralReadDataFromBuffer(data, control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), False, isRepresentable)
-                                                                                textFloatValue = MathModule.GeneralReadFloatDataFromBuffer(data, control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(control.DbMisBasePuro_get()).LSBMSB, isRepresentable)
-                                                                                control.DatoHex_Originale = StringModule.FromOneBasedByteArrayToHexString(control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), False, data)
+                                                                                rawValue = AppContext.AppContext.Devices(0).ECTCommObj.GeneralReadDataFromBuffer(data, control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), False, isRepresentable)
+                                                                                textFloatValue = MathModule.GeneralReadFloatDataFromBuffer(data, control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(control.DbMisBasePuro_get()).LSBMSB, isRepresentable)
+                                                                                control.DatoHex_Originale = StringModule.FromOneBasedByteArrayToHexString(control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), False, data)
                                                                                 control.DatoHex_Interpretato = control.DatoHex_Originale
                                                                                 control.Valore_ULONG_DaDevice = rawValue
                                                                                 control.Valore_FLOAT_DaDevice = textFloatValue
                                                                                 control.Rappresentabile = isRepresentable
                                                                                 MarkChannelRead(control, True)
                                                                             Else
-                                                                                rawValue = AppContext.AppContext.Devices(0).ECTCommObj.GeneralReadDataFromBuffer(data, control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(control.DbMisBasePuro_get()).LSBMSB, isRepresentable)
-                                                                                control.DatoHex_Originale = StringModule.FromOneBasedByteArrayToHexString(control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(control.DbMisBasePuro_get()).LSBMSB, data)
+                                                                                rawValue = AppContext.AppContext.Devices(0).ECTCommObj.GeneralReadDataFromBuffer(data, control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(control.DbMisBasePuro_get()).LSBMSB, isRepresentable)
+                                                                                control.DatoHex_Originale = StringModule.FromOneBasedByteArrayToHexString(control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(control.DbMisBasePuro_get()).LSBMSB, data)
                                                                                 control.DatoHex_Interpretato = control.DatoHex_Originale
                                                                                 control.Valore_ULONG_DaDevice = rawValue
                                                                                 control.Valore_FLOAT_DaDevice = 0
@@ -649,30 +649,30 @@ Namespace ApplicationRuntime
                                                                                 MarkChannelRead(control, True)
                                                                             End If
                                                                     End Select
-                                                                    SharedState.ItemControllers(windowIndex).HidePlaceholder(control)
+                                                                    MelriZaCommonModule.ItemControllers(windowIndex).HidePlaceholder(control)
                                                                 Else
                                                                     MarkChannelRead(control, False)
                                                                     AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(control.DbMisBasePuro_get()).DevIDVar_AllMyChannelsAreWorking = False
                                                                     AllChannelsWorking = False
-                                                                    SharedState.ItemControllers(windowIndex).OnControlChanged(control)
+                                                                    MelriZaCommonModule.ItemControllers(windowIndex).OnControlChanged(control)
                                                                 End If
                                                             ElseIf control.tipo = 13 Then
-                                                                readOk = TryGetDeviceBuffer(plan, buffer, deviceName, control.VarAddressAndSize.VarSource.FullAddressProperty(SharedState.IsGridVisible).ReadOnlyAddressValue(), control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), data)
+                                                                readOk = TryGetDeviceBuffer(plan, buffer, deviceName, control.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), data)
                                                                 If readOk Then
                                                                     swapTableBytes = False
-                                                                    tableHexText = StringModule.FromOneBasedByteArrayToHexString(CShort(control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible)), swapTableBytes, data)
+                                                                    tableHexText = StringModule.FromOneBasedByteArrayToHexString(CShort(control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)), swapTableBytes, data)
                                                                     control.DatoHex_Originale = tableHexText
                                                                     control.DatoHex_Interpretato = control.DatoHex_Originale
                                                                     control.Rappresentabile = True
                                                                     MarkChannelRead(control, True)
-                                                                    SharedState.ItemControllers(windowIndex).HidePlaceholder(control)
+                                                                    MelriZaCommonModule.ItemControllers(windowIndex).HidePlaceholder(control)
                                                                 Else
                                                                     control.DatoHex_Originale = "0"
                                                                     control.DatoHex_Interpretato = "0"
                                                                     MarkChannelRead(control, False)
                                                                     AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(control.DbMisBasePuro_get()).DevIDVar_AllMyChannelsAreWorking = False
                                                                     AllChannelsWorking = False
-                                                                    SharedState.ItemControllers(windowIndex).OnControlChanged(control)
+                                                                    MelriZaCommonModule.ItemControllers(windowIndex).OnControlChanged(control)
                                                                 End If
                                                             Else
                                                                 ' A string-typed control that is neither type 11 nor
@@ -714,10 +714,10 @@ Namespace ApplicationRuntime
                         ' reloads the table once a calibration password is available.
                         If Not control.RisultatoUltimaLettura Then
                             If control.tipo = 6 Then
-                                failedPot = SharedState.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, failedPotFound)
+                                failedPot = MelriZaCommonModule.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, failedPotFound)
                                 If failedPotFound Then
                                     If control.ComePotenziometroHaTabellaLaterale() And failedPot.tabellaCollegatacaricataCorrettamente Then
-                                        SharedState.ItemControllers(control.windowindex).PrepareOperation()
+                                        MelriZaCommonModule.ItemControllers(control.windowindex).PrepareOperation()
                                         failedPot.tabellaCollegatacaricataCorrettamente = False
                                         failedPot.iniziotabella = 0
                                         failedPot.MySideGrid.Visible = False
@@ -730,14 +730,14 @@ Namespace ApplicationRuntime
                             End If
                         Else
                             If control.tipo = 6 Then
-                                loadedPot = SharedState.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, loadedPotFound)
+                                loadedPot = MelriZaCommonModule.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, loadedPotFound)
                                 If loadedPotFound Then
                                     ' The side table is loaded only while
                                     ' tabellaCollegatacaricataCorrettamente is False.
                                     ' MarkChannelRead clears that flag on failure, so recovery
                                     ' triggers exactly one reload.
                                     If KnobController.HasCalibrationPassword(control) And Not loadedPot.tabellaCollegatacaricataCorrettamente And Not (loadedPot.condizioneReferenceChannel = 2) Then
-                                        SharedState.ItemControllers(control.windowindex).PrepareOperation()
+                                        MelriZaCommonModule.ItemControllers(control.windowindex).PrepareOperation()
                                         CalibrationTableTools.LoadSideTable(False, control, 1100, False, False)
                                     End If
                                 End If
@@ -806,39 +806,39 @@ Namespace ApplicationRuntime
             Dim arrayRefAddress As AddressS
             Dim arrayControl As CtrlWinClass
             Dim calibrationArray As MelriZa.Controllo_tipo_CalibrationArray
-            For windowIndex = 0 To UBound(SharedState.FormStates)
-                If SharedState.FormStates(windowIndex).Loaded Then
-                    If SharedState.ItemControllers(windowIndex).TabName = "" Or SharedState.ItemControllers(windowIndex).TabName = ActiveWindowProvider.GetActiveTabName() Or SharedState.ItemControllers(windowIndex).TabName = MainWindowModule.GetHiddenTabName() Then
+            For windowIndex = 0 To UBound(MelriZaCommonModule.FormStates)
+                If MelriZaCommonModule.FormStates(windowIndex).Loaded Then
+                    If MelriZaCommonModule.ItemControllers(windowIndex).TabName = "" Or MelriZaCommonModule.ItemControllers(windowIndex).TabName = ActiveWindowProvider.GetActiveTabName() Or MelriZaCommonModule.ItemControllers(windowIndex).TabName = MainWindowModule.GetHiddenTabName() Then
                         arrayRefAddress = New AddressS
-                        If SharedState.FormStates(windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
-                            For Each arrayControl In SharedState.ControlCache(windowIndex).Values
+                        If MelriZaCommonModule.FormStates(windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+                            For Each arrayControl In MelriZaCommonModule.ControlCache(windowIndex).Values
                                 Select Case arrayControl.tipo
                                     Case 104, 105
-                                        calibrationArray = SharedState.ItemControllers(arrayControl.windowindex).FindCalibrationArray(arrayControl.MyKeyInCollection, arrayFound)
+                                        calibrationArray = MelriZaCommonModule.ItemControllers(arrayControl.windowindex).FindCalibrationArray(arrayControl.MyKeyInCollection, arrayFound)
                                         If calibrationArray.animation_requested Then
-                                            If SharedState.FormStates(windowIndex).ReferenceChannel_BP1 IsNot Nothing Then
-                                                If SharedState.FormStates(windowIndex).ReferenceChannel_BP1.TemporaryChannelID <> "" Then
-                                                    If SharedState.FormStates(windowIndex).ReferenceChannel_BP1.GetParametriPerLettura(SharedState.IsGridVisible, arrayRefAddress, arrayRefSize, arrayRefFlag) Then
-                                                        If TryGetDeviceBuffer(plan, buffer, SharedState.FormStates(windowIndex).Base.Devicename, arrayRefAddress.ReadOnlyAddressValue(), arrayRefSize, data) Then
-                                                            SharedState.FormStates(windowIndex).ReferenceChannel_BP1.AssegnaValoreDaBuffer(data)
+                                            If MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP1 IsNot Nothing Then
+                                                If MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP1.TemporaryChannelID <> "" Then
+                                                    If MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP1.GetParametriPerLettura(MelriZaCommonModule.IsGridVisible, arrayRefAddress, arrayRefSize, arrayRefFlag) Then
+                                                        If TryGetDeviceBuffer(plan, buffer, MelriZaCommonModule.FormStates(windowIndex).Base.Devicename, arrayRefAddress.ReadOnlyAddressValue(), arrayRefSize, data) Then
+                                                            MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP1.AssegnaValoreDaBuffer(data)
                                                         Else
-                                                            SharedState.FormStates(windowIndex).ReferenceChannel_BP1.AzzeraValore()
+                                                            MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP1.AzzeraValore()
                                                         End If
                                                     Else
-                                                        SharedState.FormStates(windowIndex).ReferenceChannel_BP1.AzzeraValore()
+                                                        MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP1.AzzeraValore()
                                                     End If
                                                 End If
                                             End If
-                                            If SharedState.FormStates(windowIndex).ReferenceChannel_BP2 IsNot Nothing Then
-                                                If SharedState.FormStates(windowIndex).ReferenceChannel_BP2.TemporaryChannelID <> "" Then
-                                                    If SharedState.FormStates(windowIndex).ReferenceChannel_BP2.GetParametriPerLettura(SharedState.IsGridVisible, arrayRefAddress, arrayRefSize, arrayRefFlag) Then
-                                                        If TryGetDeviceBuffer(plan, buffer, SharedState.FormStates(windowIndex).Base.Devicename, arrayRefAddress.ReadOnlyAddressValue(), arrayRefSize, data) Then
-                                                            SharedState.FormStates(windowIndex).ReferenceChannel_BP2.AssegnaValoreDaBuffer(data)
+                                            If MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP2 IsNot Nothing Then
+                                                If MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP2.TemporaryChannelID <> "" Then
+                                                    If MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP2.GetParametriPerLettura(MelriZaCommonModule.IsGridVisible, arrayRefAddress, arrayRefSize, arrayRefFlag) Then
+                                                        If TryGetDeviceBuffer(plan, buffer, MelriZaCommonModule.FormStates(windowIndex).Base.Devicename, arrayRefAddress.ReadOnlyAddressValue(), arrayRefSize, data) Then
+                                                            MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP2.AssegnaValoreDaBuffer(data)
                                                         Else
-                                                            SharedState.FormStates(windowIndex).ReferenceChannel_BP2.AzzeraValore()
+                                                            MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP2.AzzeraValore()
                                                         End If
                                                     Else
-                                                        SharedState.FormStates(windowIndex).ReferenceChannel_BP2.AzzeraValore()
+                                                        MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP2.AzzeraValore()
                                                     End If
                                                 End If
                                             End If
@@ -850,20 +850,20 @@ Namespace ApplicationRuntime
                 End If
             Next
 
-            For windowIndex = 0 To UBound(SharedState.FormStates)
-                If SharedState.FormStates(windowIndex).Loaded Then
-                    If SharedState.ItemControllers(windowIndex).TabName = "" Or SharedState.ItemControllers(windowIndex).TabName = ActiveWindowProvider.GetActiveTabName() Or SharedState.ItemControllers(windowIndex).TabName = MainWindowModule.GetHiddenTabName() Or (AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Or AppContext.AppContext.AlarmManager.AlarmIsBeingConfigured) Or LogService.IsContinuousLogging And SharedState.FormStates(windowIndex).LogEnable Or LogService.IsTriggerLogging And SharedState.FormStates(windowIndex).LogEnable Then
-                        If SharedState.FormStates(windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
-                            For Each stabilityControl As CtrlWinClass In SharedState.ControlCache(windowIndex).Values
+            For windowIndex = 0 To UBound(MelriZaCommonModule.FormStates)
+                If MelriZaCommonModule.FormStates(windowIndex).Loaded Then
+                    If MelriZaCommonModule.ItemControllers(windowIndex).TabName = "" Or MelriZaCommonModule.ItemControllers(windowIndex).TabName = ActiveWindowProvider.GetActiveTabName() Or MelriZaCommonModule.ItemControllers(windowIndex).TabName = MainWindowModule.GetHiddenTabName() Or (AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Or AppContext.AppContext.AlarmManager.AlarmIsBeingConfigured) Or LogService.IsContinuousLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable Or LogService.IsTriggerLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable Then
+                        If MelriZaCommonModule.FormStates(windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+                            For Each stabilityControl As CtrlWinClass In MelriZaCommonModule.ControlCache(windowIndex).Values
                                 Select Case stabilityControl.tipo
                                     Case 104, 105
-                                        Dim stabilityArray As MelriZa.Controllo_tipo_CalibrationArray = SharedState.ItemControllers(stabilityControl.windowindex).FindCalibrationArray(stabilityControl.MyKeyInCollection, stabilityArrayFound)
+                                        Dim stabilityArray As MelriZa.Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(stabilityControl.windowindex).FindCalibrationArray(stabilityControl.MyKeyInCollection, stabilityArrayFound)
                                         Dim formulaNames As List(Of String)
                                         ' Formulas are loaded once per window, before the first
                                         ' stability refresh that needs them.
-                                        If Not SharedState.FormStates(stabilityControl.windowindex).FormuleCaricate Then
+                                        If Not MelriZaCommonModule.FormStates(stabilityControl.windowindex).FormuleCaricate Then
                                             formulaNames = New List(Of String)
-                                            SharedState.ItemControllers(stabilityControl.windowindex).LoadCalibrationControls(formulaNames)
+                                            MelriZaCommonModule.ItemControllers(stabilityControl.windowindex).LoadCalibrationControls(formulaNames)
                                         End If
                                         ' Stability levels 0 to 2 ask the array to refresh from
                                         ' the device. Reaching level 3 counts as a successful read
@@ -909,7 +909,7 @@ Namespace ApplicationRuntime
                     Dim binary As String = "b"
                     Dim lastBit As String = ""
                     Dim nibble As Integer = 0
-                    Dim size As Integer = control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible)
+                    Dim size As Integer = control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)
                     If size > 0 Then
                         Dim hexValue As String
                         Dim index, bitIndex As Integer
@@ -957,7 +957,7 @@ Namespace ApplicationRuntime
                         Dim originalBinary As String = "b"
                         Dim originalLastBit As String = ""
                         Dim originalNibble As Integer = 0
-                        Dim originalSize As Integer = control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible)
+                        Dim originalSize As Integer = control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)
                         If originalSize > 0 Then
                             Dim originalHex As String
                             Dim originalIndex, originalBitIndex As Integer
@@ -998,7 +998,7 @@ Namespace ApplicationRuntime
 
         ''' <summary>
         ''' Collects, for every window that is read on this round, the byte ranges to fetch into
-        ''' SharedState.ReadRanges and the per-device blocks in plan. It then runs the read through
+        ''' MelriZaCommonModule.ReadRanges and the per-device blocks in plan. It then runs the read through
         ''' BuildDevicePacketLists. The window filter must match ReadChannelValues.
         ''' </summary>
         Public Sub BuildReadPlan(ByRef plan As Dictionary(Of String, DeviceBlockInfo), ByRef buffer() As BufferEntry)
@@ -1014,37 +1014,37 @@ Namespace ApplicationRuntime
             AppContext.AppContext.AlarmManager.WaitingForData = False
             entryCount = 0
             Dim readExtraChannels As Boolean
-            For windowIndex = 0 To UBound(SharedState.FormStates)
-                If SharedState.FormStates(windowIndex).Loaded And SharedState.FormStates(windowIndex).QuantitaOggettiFinestra > 0 Then
-                    If SharedState.ItemControllers(windowIndex).TabName = "" Or SharedState.ItemControllers(windowIndex).TabName = ActiveWindowProvider.GetActiveTabName() Or SharedState.ItemControllers(windowIndex).TabName = MainWindowModule.GetHiddenTabName() Or (AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Or AppContext.AppContext.AlarmManager.AlarmIsBeingConfigured) Or LogService.IsContinuousLogging And SharedState.FormStates(windowIndex).LogEnable And Not SharedState.ItemControllers(windowIndex).IsFlagged Or LogService.IsTriggerLogging And SharedState.FormStates(windowIndex).LogEnable And SharedState.ItemControllers(windowIndex).IsFlagged Or ForceRefresh Then
-                        If SharedState.FormStates(windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
-                            For Each arrayControl As CtrlWinClass In SharedState.ControlCache(windowIndex).Values
+            For windowIndex = 0 To UBound(MelriZaCommonModule.FormStates)
+                If MelriZaCommonModule.FormStates(windowIndex).Loaded And MelriZaCommonModule.FormStates(windowIndex).QuantitaOggettiFinestra > 0 Then
+                    If MelriZaCommonModule.ItemControllers(windowIndex).TabName = "" Or MelriZaCommonModule.ItemControllers(windowIndex).TabName = ActiveWindowProvider.GetActiveTabName() Or MelriZaCommonModule.ItemControllers(windowIndex).TabName = MainWindowModule.GetHiddenTabName() Or (AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Or AppContext.AppContext.AlarmManager.AlarmIsBeingConfigured) Or LogService.IsContinuousLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable And Not MelriZaCommonModule.ItemControllers(windowIndex).IsFlagged Or LogService.IsTriggerLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable And MelriZaCommonModule.ItemControllers(windowIndex).IsFlagged Or ForceRefresh Then
+                        If MelriZaCommonModule.FormStates(windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+                            For Each arrayControl As CtrlWinClass In MelriZaCommonModule.ControlCache(windowIndex).Values
                                 If arrayControl.DbMisBasePuro_get() <> "" Then
                                     deviceName = arrayControl.DbMisBasePuro_get()
                                     If Not plan.ContainsKey(deviceName) Then plan.Add(deviceName, New DeviceBlockInfo)
                                 End If
                                 Select Case arrayControl.tipo
                                     Case 104, 105
-                                        Dim calibrationArray As MelriZa.Controllo_tipo_CalibrationArray = SharedState.ItemControllers(arrayControl.windowindex).FindCalibrationArray(arrayControl.MyKeyInCollection, arrayFound)
-                                        If calibrationArray.animation_requested And SharedState.FormStates(windowIndex).Base.Parola_Ok Then
+                                        Dim calibrationArray As MelriZa.Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(arrayControl.windowindex).FindCalibrationArray(arrayControl.MyKeyInCollection, arrayFound)
+                                        If calibrationArray.animation_requested And MelriZaCommonModule.FormStates(windowIndex).Base.Parola_Ok Then
                                             Dim arrayInfo As DeviceBlockInfo = plan(deviceName)
-                                            arrayInfo.BaseCanId = SharedState.ItemControllers(windowIndex).GetEntryGroup(arrayControl.CommIdListIndex)
+                                            arrayInfo.BaseCanId = MelriZaCommonModule.ItemControllers(windowIndex).GetEntryGroup(arrayControl.CommIdListIndex)
                                             plan(deviceName) = arrayInfo
-                                            If SharedState.FormStates(windowIndex).ReferenceChannel_BP1 IsNot Nothing Then
-                                                If SharedState.FormStates(windowIndex).ReferenceChannel_BP1.TemporaryChannelID <> "" Then
-                                                    If SharedState.FormStates(windowIndex).ReferenceChannel_BP1.GetParametriPerLettura(SharedState.IsGridVisible, refAddress, refSize, refFlag) Then
-                                                        AddReadRange(plan, SharedState.FormStates(windowIndex).Base.Devicename, SharedState.ReadRanges, entryCount, refAddress.ReadOnlyAddressValue(), refSize)
+                                            If MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP1 IsNot Nothing Then
+                                                If MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP1.TemporaryChannelID <> "" Then
+                                                    If MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP1.GetParametriPerLettura(MelriZaCommonModule.IsGridVisible, refAddress, refSize, refFlag) Then
+                                                        AddReadRange(plan, MelriZaCommonModule.FormStates(windowIndex).Base.Devicename, MelriZaCommonModule.ReadRanges, entryCount, refAddress.ReadOnlyAddressValue(), refSize)
                                                     Else
-                                                        SharedState.FormStates(windowIndex).ReferenceChannel_BP1.AzzeraValore()
+                                                        MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP1.AzzeraValore()
                                                     End If
                                                 End If
                                             End If
-                                            If SharedState.FormStates(windowIndex).ReferenceChannel_BP2 IsNot Nothing Then
-                                                If SharedState.FormStates(windowIndex).ReferenceChannel_BP2.TemporaryChannelID <> "" Then
-                                                    If SharedState.FormStates(windowIndex).ReferenceChannel_BP2.GetParametriPerLettura(SharedState.IsGridVisible, refAddress, refSize, refFlag) Then
-                                                        AddReadRange(plan, SharedState.FormStates(windowIndex).Base.Devicename, SharedState.ReadRanges, entryCount, refAddress.ReadOnlyAddressValue(), refSize)
+                                            If MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP2 IsNot Nothing Then
+                                                If MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP2.TemporaryChannelID <> "" Then
+                                                    If MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP2.GetParametriPerLettura(MelriZaCommonModule.IsGridVisible, refAddress, refSize, refFlag) Then
+                                                        AddReadRange(plan, MelriZaCommonModule.FormStates(windowIndex).Base.Devicename, MelriZaCommonModule.ReadRanges, entryCount, refAddress.ReadOnlyAddressValue(), refSize)
                                                     Else
-                                                        SharedState.FormStates(windowIndex).ReferenceChannel_BP2.AzzeraValore()
+                                                        MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP2.AzzeraValore()
                                                     End If
                                                 End If
                                             End If
@@ -1052,13 +1052,13 @@ Namespace ApplicationRuntime
                                 End Select
                             Next
                         End If
-                        For Each control As CtrlWinClass In SharedState.ControlCache(windowIndex).Values
+                        For Each control As CtrlWinClass In MelriZaCommonModule.ControlCache(windowIndex).Values
                             If control.AbilitatoAllaComunicazione Then
                                 If control.DbMisBasePuro_get() <> "" Then
                                     deviceName = control.DbMisBasePuro_get()
                                     If Not plan.ContainsKey(deviceName) Then plan.Add(deviceName, New DeviceBlockInfo)
                                 End If
-                                If SharedState.ItemControllers(windowIndex).IsEntryActive(control.CommIdListIndex) Then
+                                If MelriZaCommonModule.ItemControllers(windowIndex).IsEntryActive(control.CommIdListIndex) Then
                                     If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(control.DbMisBasePuro_get()).StaticTableStartAddress.IsOK() Then
                                         ' The refresh flag is cleared for every planned control
                                         ' and set again below. A control not chosen on this round
@@ -1101,10 +1101,10 @@ Namespace ApplicationRuntime
                                         If Not control.RisultatoUltimaLettura Or mustRead Or ForceRefresh Then control.DaRefreshareInQuestoGiro = True
                                         If control.DaRefreshareInQuestoGiro Then
                                             Dim info As DeviceBlockInfo = plan(deviceName)
-                                            info.BaseCanId = SharedState.ItemControllers(windowIndex).GetEntryGroup(control.CommIdListIndex)
+                                            info.BaseCanId = MelriZaCommonModule.ItemControllers(windowIndex).GetEntryGroup(control.CommIdListIndex)
                                             plan(deviceName) = info
                                             Dim varAddress As New AddressS
-                                            If SharedState.FormStates(windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+                                            If MelriZaCommonModule.FormStates(windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
                                                 Dim calibrationAddress As New AddressS
                                                 calibrationAddress = GetCalibrationAddress(AppContext.AppContext.OwnerForm, control)
                                                 If calibrationAddress.IsOK() Then
@@ -1114,28 +1114,28 @@ Namespace ApplicationRuntime
                                                     ' ReadChannelValues looks up the buffer by that
                                                     ' property.
                                                     varAddress.SetAddress(CULng(calibrationAddress.ReadOnlyAddressValue() + control.VarAddressAndSize.VarSource.CalibrationOffset))
-                                                    control.VarAddressAndSize.VarSource.FullAddressProperty(SharedState.IsGridVisible) = CType(varAddress.Clone(), AddressS)
+                                                    control.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible) = CType(varAddress.Clone(), AddressS)
                                                 End If
                                             Else
-                                                varAddress = control.VarAddressAndSize.VarSource.FullAddressProperty(SharedState.IsGridVisible)
+                                                varAddress = control.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible)
                                             End If
                                             If varAddress.IsOK() Then
                                                 Select Case control.tipo
                                                     Case 13
-                                                        If SharedState.FormStates(windowIndex).Frozen Or EditPermissions.CanReadTables Then
-                                                            If varAddress.IsOK() And Not control.VarAddressAndSize.VarSource.Illeggibile() Then AddReadRange(plan, deviceName, SharedState.ReadRanges, entryCount, varAddress.ReadOnlyAddressValue(), control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible))
+                                                        If MelriZaCommonModule.FormStates(windowIndex).Frozen Or EditPermissions.CanReadTables Then
+                                                            If varAddress.IsOK() And Not control.VarAddressAndSize.VarSource.Illeggibile() Then AddReadRange(plan, deviceName, MelriZaCommonModule.ReadRanges, entryCount, varAddress.ReadOnlyAddressValue(), control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible))
                                                         End If
                                                     Case 104, 105
-                                                        If SharedState.FormStates(windowIndex).ComunicazioneInFail Then
-                                                            SharedState.ItemControllers(windowIndex).ReportArrayFailure(True, control, -1, False, True, True)
+                                                        If MelriZaCommonModule.FormStates(windowIndex).ComunicazioneInFail Then
+                                                            MelriZaCommonModule.ItemControllers(windowIndex).ReportArrayFailure(True, control, -1, False, True, True)
                                                         Else
                                                             If control.DaRefreshareInQuestoGiro Then
-                                                                Dim stabilityArray As MelriZa.Controllo_tipo_CalibrationArray = SharedState.ItemControllers(control.windowindex).FindCalibrationArray(control.MyKeyInCollection, stabilityArrayFound)
+                                                                Dim stabilityArray As MelriZa.Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(control.windowindex).FindCalibrationArray(control.MyKeyInCollection, stabilityArrayFound)
                                                                 If Not (CInt(stabilityArray.Stability) < 2) Then stabilityArray.Stability = CType(2, ECTConst.ArrayStabilitylevels)
                                                             End If
                                                         End If
                                                     Case Else
-                                                        If SharedState.FormStates(windowIndex).Frozen Or Not (control.tipo = 11) Or control.tipo = 11 And EditPermissions.CanReadStrings Then
+                                                        If MelriZaCommonModule.FormStates(windowIndex).Frozen Or Not (control.tipo = 11) Or control.tipo = 11 And EditPermissions.CanReadStrings Then
                                                             If varAddress.IsOK() And Not control.VarAddressAndSize.VarSource.Illeggibile() Then
                                                                 If control.tipo = 103 Then
                                                                     Dim windowTitle As String = CalibrationTools.GetWindowTitle(control)
@@ -1144,15 +1144,15 @@ Namespace ApplicationRuntime
                                                                     ' the loaded parameters.
                                                                     LoadDeviceParameters(control.windowindex, windowTitle)
                                                                 End If
-                                                                If control.tipo = 103 And SharedState.FormStates(windowIndex).Base.Parola_Ok Or Not (control.tipo = 103) Then AddReadRange(plan, deviceName, SharedState.ReadRanges, entryCount, varAddress.ReadOnlyAddressValue(), control.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible))
+                                                                If control.tipo = 103 And MelriZaCommonModule.FormStates(windowIndex).Base.Parola_Ok Or Not (control.tipo = 103) Then AddReadRange(plan, deviceName, MelriZaCommonModule.ReadRanges, entryCount, varAddress.ReadOnlyAddressValue(), control.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible))
                                                                 If control.tipo = 6 Then
-                                                                    Dim pot As MelriZa.Controllo_tipo_potenziometro = SharedState.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, potFound)
+                                                                    Dim pot As MelriZa.Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, potFound)
                                                                     If potFound Then
                                                                         If pot.BreakPoint1_ReferenceChannel.TemporaryChannelID <> "" Then
-                                                                            If pot.BreakPoint1_ReferenceChannel.GetParametriPerLettura(SharedState.IsGridVisible, refAddress, refSize, refFlag) Then AddReadRange(plan, deviceName, SharedState.ReadRanges, entryCount, refAddress.ReadOnlyAddressValue(), refSize)
+                                                                            If pot.BreakPoint1_ReferenceChannel.GetParametriPerLettura(MelriZaCommonModule.IsGridVisible, refAddress, refSize, refFlag) Then AddReadRange(plan, deviceName, MelriZaCommonModule.ReadRanges, entryCount, refAddress.ReadOnlyAddressValue(), refSize)
                                                                         End If
                                                                         If pot.BreakPoint2_ReferenceChannel.TemporaryChannelID <> "" Then
-                                                                            If pot.BreakPoint2_ReferenceChannel.GetParametriPerLettura(SharedState.IsGridVisible, refAddress, refSize, refFlag) Then AddReadRange(plan, deviceName, SharedState.ReadRanges, entryCount, refAddress.ReadOnlyAddressValue(), refSize)
+                                                                            If pot.BreakPoint2_ReferenceChannel.GetParametriPerLettura(MelriZaCommonModule.IsGridVisible, refAddress, refSize, refFlag) Then AddReadRange(plan, deviceName, MelriZaCommonModule.ReadRanges, entryCount, refAddress.ReadOnlyAddressValue(), refSize)
                                                                         End If
                                                                     End If
                                                                 End If
@@ -1162,14 +1162,14 @@ Namespace ApplicationRuntime
                                                 ' The window fail flag follows the last control
                                                 ' examined. One control without a valid address sets
                                                 ' it, and a later valid one clears it again.
-                                                SharedState.FormStates(windowIndex).ComunicazioneInFail = False
+                                                MelriZaCommonModule.FormStates(windowIndex).ComunicazioneInFail = False
                                             Else
-                                                SharedState.FormStates(windowIndex).ComunicazioneInFail = True
+                                                MelriZaCommonModule.FormStates(windowIndex).ComunicazioneInFail = True
                                                 AllChannelsWorking = False
                                             End If
                                         End If
                                     Else
-                                        SharedState.FormStates(windowIndex).ComunicazioneInFail = True
+                                        MelriZaCommonModule.FormStates(windowIndex).ComunicazioneInFail = True
                                     End If
                                 End If
                             End If
@@ -1183,7 +1183,7 @@ Namespace ApplicationRuntime
                 If LogService.PrimaryLogger IsNot Nothing Then
                     If LogService.PrimaryLogger.triggerModeLogging.Enabled Then
                         For Each channel As OnTheFlyChannel In LogService.PrimaryLogger.triggerModeLogging.channelList
-                            AddReadRange(plan, channel.GetDeviceName(), SharedState.ReadRanges, entryCount, channel.GetFullAddress().ReadOnlyAddressValue(), channel.GetNBytes())
+                            AddReadRange(plan, channel.GetDeviceName(), MelriZaCommonModule.ReadRanges, entryCount, channel.GetFullAddress().ReadOnlyAddressValue(), channel.GetNBytes())
                             ' A logger or alarm channel sets the device's base identifier from the
                             ' catalog only when no window control has already set it.
                             If plan(channel.GetDeviceName()).BaseCanId = 0 Then
@@ -1195,7 +1195,7 @@ Namespace ApplicationRuntime
                     End If
                     If LogService.PrimaryLogger.triggerModeAlternativeInterval.Enabled Then
                         For Each channel As OnTheFlyChannel In LogService.PrimaryLogger.triggerModeAlternativeInterval.channelList
-                            AddReadRange(plan, channel.GetDeviceName(), SharedState.ReadRanges, entryCount, channel.GetFullAddress().ReadOnlyAddressValue(), channel.GetNBytes())
+                            AddReadRange(plan, channel.GetDeviceName(), MelriZaCommonModule.ReadRanges, entryCount, channel.GetFullAddress().ReadOnlyAddressValue(), channel.GetNBytes())
                             If plan(channel.GetDeviceName()).BaseCanId = 0 Then
                                 Dim channelInfo As DeviceBlockInfo = plan(channel.GetDeviceName())
                                 channelInfo.BaseCanId = AppContext.AppContext.DeviceCatalog.GetDevice_App_CANK_Applied_Id_ANY_from_UnknownDeviceKey(channel.GetDeviceName())
@@ -1207,7 +1207,7 @@ Namespace ApplicationRuntime
                 If LogService.SecondaryLogger IsNot Nothing Then
                     If LogService.SecondaryLogger.triggerModeLogging.Enabled Then
                         For Each channel As OnTheFlyChannel In LogService.SecondaryLogger.triggerModeLogging.channelList
-                            AddReadRange(plan, channel.GetDeviceName(), SharedState.ReadRanges, entryCount, channel.GetFullAddress().ReadOnlyAddressValue(), channel.GetNBytes())
+                            AddReadRange(plan, channel.GetDeviceName(), MelriZaCommonModule.ReadRanges, entryCount, channel.GetFullAddress().ReadOnlyAddressValue(), channel.GetNBytes())
                             If plan(channel.GetDeviceName()).BaseCanId = 0 Then
                                 Dim channelInfo As DeviceBlockInfo = plan(channel.GetDeviceName())
                                 channelInfo.BaseCanId = AppContext.AppContext.DeviceCatalog.GetDevice_App_CANK_Applied_Id_ANY_from_UnknownDeviceKey(channel.GetDeviceName())
@@ -1217,7 +1217,7 @@ Namespace ApplicationRuntime
                     End If
                     If LogService.SecondaryLogger.triggerModeAlternativeInterval.Enabled Then
                         For Each channel As OnTheFlyChannel In LogService.SecondaryLogger.triggerModeAlternativeInterval.channelList
-                            AddReadRange(plan, channel.GetDeviceName(), SharedState.ReadRanges, entryCount, channel.GetFullAddress().ReadOnlyAddressValue(), channel.GetNBytes())
+                            AddReadRange(plan, channel.GetDeviceName(), MelriZaCommonModule.ReadRanges, entryCount, channel.GetFullAddress().ReadOnlyAddressValue(), channel.GetNBytes())
                             If plan(channel.GetDeviceName()).BaseCanId = 0 Then
                                 Dim channelInfo As DeviceBlockInfo = plan(channel.GetDeviceName())
                                 channelInfo.BaseCanId = AppContext.AppContext.DeviceCatalog.GetDevice_App_CANK_Applied_Id_ANY_from_UnknownDeviceKey(channel.GetDeviceName())
@@ -1233,7 +1233,7 @@ Namespace ApplicationRuntime
                     ' LastCheckTime, or on every round while alarms are being configured.
                     If secondsSinceCheck > AppContext.AppContext.AlarmManager.CheckInterval Or AppContext.AppContext.AlarmManager.AlarmIsBeingConfigured Then
                         For Each channel As OnTheFlyChannel In AppContext.AppContext.AlarmManager.alarmTrigger.channelList
-                            AddReadRange(plan, channel.GetDeviceName(), SharedState.ReadRanges, entryCount, channel.GetFullAddress().ReadOnlyAddressValue(), channel.GetNBytes())
+                            AddReadRange(plan, channel.GetDeviceName(), MelriZaCommonModule.ReadRanges, entryCount, channel.GetFullAddress().ReadOnlyAddressValue(), channel.GetNBytes())
                             If plan(channel.GetDeviceName()).BaseCanId = 0 Then
                                 Dim channelInfo As DeviceBlockInfo = plan(channel.GetDeviceName())
                                 channelInfo.BaseCanId = AppContext.AppContext.DeviceCatalog.GetDevice_App_CANK_Applied_Id_ANY_from_UnknownDeviceKey(channel.GetDeviceName())
@@ -1283,7 +1283,7 @@ Namespace ApplicationRuntime
         ''' entryCount+1. For example, &amp;H1000 with size 4 adds entries for &amp;H1000,
         ''' &amp;H1001, &amp;H1002 and &amp;H1003, and the device's ChannelCount grows by 4.
         ''' </summary>
-        Public Sub AddReadRange(ByRef plan As Dictionary(Of String, DeviceBlockInfo), ByVal deviceName As String, ByRef ranges() As SharedState.ReadRangeEntry, ByRef entryCount As Integer, ByVal startAddress As ULong, ByVal size As Integer)
+        Public Sub AddReadRange(ByRef plan As Dictionary(Of String, DeviceBlockInfo), ByVal deviceName As String, ByRef ranges() As MelriZaCommonModule.ReadRangeEntry, ByRef entryCount As Integer, ByVal startAddress As ULong, ByVal size As Integer)
             ' A device seen only here, such as one used only by a logger or alarm channel, gets a
             ' default block so the lookups below cannot fail.
             If Not plan.ContainsKey(deviceName) Then plan.Add(deviceName, New DeviceBlockInfo)
@@ -1365,7 +1365,7 @@ Namespace ApplicationRuntime
         End Sub
 
         ''' <summary>
-        ''' Turns the 1-based SharedState.ReadRanges list, one entry per byte, into per-device
+        ''' Turns the 1-based MelriZaCommonModule.ReadRanges list, one entry per byte, into per-device
         ''' packet lists. It reads them either synchronously or through the worker, then builds the
         ''' flat byte buffer that TryGetDeviceBuffer serves from. rangeCount must equal the
         ''' entryCount that AddReadRange produced.
@@ -1392,11 +1392,11 @@ Namespace ApplicationRuntime
                     ReDim Preserve varLocations(UBound(varLocations) + plan(name).ChannelCount)
                     ReDim Preserve deviceInfos(deviceIndex)
                     For rangeIndex = 1 To rangeCount
-                        If SharedState.ReadRanges(rangeIndex).FileName = name Then
+                        If MelriZaCommonModule.ReadRanges(rangeIndex).FileName = name Then
                             varLocations(varIndex).Devicename = name
                             varLocations(varIndex).DLV.idDevice = CByte(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(name).AskBaseCANId_Application_IDEFI)
-                            varLocations(varIndex).DLV.MemAddr = SharedState.ReadRanges(rangeIndex).StartAddress
-                            varLocations(varIndex).DLV.MemAddrEnd = SharedState.ReadRanges(rangeIndex).FileChecksum
+                            varLocations(varIndex).DLV.MemAddr = MelriZaCommonModule.ReadRanges(rangeIndex).StartAddress
+                            varLocations(varIndex).DLV.MemAddrEnd = MelriZaCommonModule.ReadRanges(rangeIndex).FileChecksum
                             varLocations(varIndex).DLV.Value = 0
                             varCount += 1
                             varIndex = CShort(varIndex + 1)
@@ -1475,7 +1475,7 @@ Namespace ApplicationRuntime
         ''' <summary>
         ''' A 15 ms period gives PollRateHz = 1/0.015, about 66.67 Hz.
         ''' </summary>
-        Public Function SetFastPollPeriod() As Integer
+        Public Function GetFastPollPeriod() As Integer
             Dim tempo_sleep_pj As Integer
             tempo_sleep_pj = 15
             PollRateHz = 1 / (tempo_sleep_pj / 1000)
@@ -1503,7 +1503,7 @@ Namespace ApplicationRuntime
             Next
             Dim windowControls As Dictionary(Of Integer, CtrlWinClass)
             Dim control As CtrlWinClass
-            For Each windowControls In SharedState.ControlCache.Values
+            For Each windowControls In MelriZaCommonModule.ControlCache.Values
                 For Each control In windowControls.Values
                     If control.AbilitatoAllaComunicazione Then enabledDevices(control.DbMisBasePuro_get()) = True
                 Next
@@ -1513,7 +1513,7 @@ Namespace ApplicationRuntime
             Dim otherControl As CtrlWinClass
             For Each deviceKey In AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Keys
                 If enabledDevices(deviceKey) Then
-                    For Each otherControls In SharedState.ControlCache.Values
+                    For Each otherControls In MelriZaCommonModule.ControlCache.Values
                         For Each otherControl In otherControls.Values
                             If otherControl.CtrlAggiornabile Then
                                 Select Case otherControl.tipo
@@ -1544,9 +1544,9 @@ Namespace ApplicationRuntime
         ''' CalibrationOffset to baseAddress. Any other mode returns an empty address.
         ''' </summary>
         Public Function GetChannelAddress(ByVal control As CtrlWinClass, ByVal baseAddress As ULong) As AddressS
-            Select Case SharedState.FormStates(control.windowindex).Sottomodalita_comunicazione
+            Select Case MelriZaCommonModule.FormStates(control.windowindex).Sottomodalita_comunicazione
                 Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_NESSUNA_COMUNICAZIONE, MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_STANDARD
-                    Return control.VarAddressAndSize.VarSource.FullAddressProperty(SharedState.IsGridVisible)
+                    Return control.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible)
                 Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE
                     Return CreateAddress(CULng(baseAddress + control.VarAddressAndSize.VarSource.CalibrationOffset))
                 Case Else
@@ -1571,13 +1571,13 @@ Namespace ApplicationRuntime
                 Select Case control.tipo
                     Case 6
                         If control.tipo = 6 Then
-                            Dim pot As MelriZa.Controllo_tipo_potenziometro = SharedState.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, potFound)
+                            Dim pot As MelriZa.Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, potFound)
                             If control.ComePotenziometroHaTabellaLaterale() Then
                                 If pot.tabellaCollegatacaricataCorrettamente Then pot.tabellaCollegatacaricataCorrettamente = False
                             End If
                         End If
                     Case 104, 105
-                        Dim calibrationArray As MelriZa.Controllo_tipo_CalibrationArray = SharedState.ItemControllers(control.windowindex).FindCalibrationArray(control.MyKeyInCollection, arrayFound)
+                        Dim calibrationArray As MelriZa.Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(control.windowindex).FindCalibrationArray(control.MyKeyInCollection, arrayFound)
                         If calibrationArray.Stability = CType(3, ECTConst.ArrayStabilitylevels) Then calibrationArray.Stability = CType(2, ECTConst.ArrayStabilitylevels)
                 End Select
             End If
@@ -1688,9 +1688,9 @@ Namespace ApplicationRuntime
             Dim rawDefault As ULong
             Dim i As Integer
             Dim convertedValue As Double
-            For i = 0 To UBound(SharedState.FormStates)
-                If SharedState.FormStates(i).Loaded Then
-                    For Each control As CtrlWinClass In SharedState.ControlCache(i).Values
+            For i = 0 To UBound(MelriZaCommonModule.FormStates)
+                If MelriZaCommonModule.FormStates(i).Loaded Then
+                    For Each control As CtrlWinClass In MelriZaCommonModule.ControlCache(i).Values
                         If control.CtrlAggiornabile Then
                             If control.tipo = 6 Then
                                 ' Only potentiometers bound to sliders 0 to 6 get a knob range.
@@ -1702,7 +1702,7 @@ Namespace ApplicationRuntime
                                     stepCount = KnobController.IntegerPower(256, CShort(byteCount)) - 1
                                     If Not (rawDefault < 0) Then
                                         convertedValue = CalibrationTableTools.ConvertCustomValue(control, rawDefault, stepCount)
-                                        KnobController.StoreKnobRaw(control.PotSliderID, stepCount, CInt(SharedState.ItemControllers(i).GetMinLimit(control)), CInt(SharedState.ItemControllers(i).GetMaxLimit(control)), convertedValue, byteCount)
+                                        KnobController.StoreKnobRaw(control.PotSliderID, stepCount, CInt(MelriZaCommonModule.ItemControllers(i).GetMinLimit(control)), CInt(MelriZaCommonModule.ItemControllers(i).GetMaxLimit(control)), convertedValue, byteCount)
                                     End If
                                 End If
                             End If
@@ -1731,7 +1731,7 @@ Namespace ApplicationRuntime
                     KnobController.IsCommunicating = False
                     KnobController.HandleKnobLinkState()
                     MainWindowModule.SetPotCommandOff()
-                    MessageBoxHelper.ShowMessage(AppContext.AppContext.OwnerForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageIndex, SharedState.OperatorName, MsgBoxStyle.Exclamation, 97, Nothing)
+                    MessageBoxHelper.ShowMessage(AppContext.AppContext.OwnerForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageIndex, MelriZaCommonModule.OperatorName, MsgBoxStyle.Exclamation, 97, Nothing)
                 Else
                     KnobController.IsCommunicating = True
                     KnobController.HandleKnobLinkState()
@@ -1740,8 +1740,8 @@ Namespace ApplicationRuntime
                         KnobController.HandleKnobLinkState()
                         MainWindowModule.SetPotCommandOff()
                     Else
-                        For windowIndex As Short = 0 To UBound(SharedState.FormStates)
-                            If SharedState.FormStates(windowIndex).Loaded Then KnobController.UpdateKnobsInWindow(windowIndex)
+                        For windowIndex As Short = 0 To UBound(MelriZaCommonModule.FormStates)
+                            If MelriZaCommonModule.FormStates(windowIndex).Loaded Then KnobController.UpdateKnobsInWindow(windowIndex)
                         Next
                         MainWindowModule.SetPotCommandOn()
                     End If
@@ -1754,14 +1754,14 @@ Namespace ApplicationRuntime
             Dim windowIndex As Short
             Dim control As CtrlWinClass
             Dim potFound As Boolean
-            For windowIndex = 0 To UBound(SharedState.FormStates)
-                If SharedState.FormStates(windowIndex).Loaded Then
-                    SharedState.ItemControllers(windowIndex).PrepareOperation()
-                    For Each control In SharedState.ControlCache(windowIndex).Values
+            For windowIndex = 0 To UBound(MelriZaCommonModule.FormStates)
+                If MelriZaCommonModule.FormStates(windowIndex).Loaded Then
+                    MelriZaCommonModule.ItemControllers(windowIndex).PrepareOperation()
+                    For Each control In MelriZaCommonModule.ControlCache(windowIndex).Values
                         If control.CtrlAggiornabile Then
                             Select Case control.tipo
                                 Case 6
-                                    Dim pot As MelriZa.Controllo_tipo_potenziometro = SharedState.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, potFound)
+                                    Dim pot As MelriZa.Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, potFound)
                                     ' Only a passage with a non-blank object GUID is sent with
                                     ' code 1150 and then cleared, so it is sent once.
                                     If New String(control.CalibrazionePassaggio.ECTObjectGUID).Trim() <> "" Then
@@ -1776,8 +1776,8 @@ Namespace ApplicationRuntime
         End Sub
 
         Public Sub ClearAllWindowLayouts()
-            For windowIndex As Short = 0 To UBound(SharedState.FormStates)
-                If SharedState.FormStates(windowIndex).Loaded Then SharedState.ItemControllers(windowIndex).PrepareOperation()
+            For windowIndex As Short = 0 To UBound(MelriZaCommonModule.FormStates)
+                If MelriZaCommonModule.FormStates(windowIndex).Loaded Then MelriZaCommonModule.ItemControllers(windowIndex).PrepareOperation()
             Next
         End Sub
 
@@ -1788,14 +1788,14 @@ Namespace ApplicationRuntime
             Dim windowIndex As Short
             Dim control As CtrlWinClass
             Dim potFound As Boolean
-            For windowIndex = 0 To UBound(SharedState.FormStates)
-                If SharedState.FormStates(windowIndex).Loaded Then
-                    SharedState.ItemControllers(windowIndex).PrepareOperation()
-                    For Each control In SharedState.ControlCache(windowIndex).Values
+            For windowIndex = 0 To UBound(MelriZaCommonModule.FormStates)
+                If MelriZaCommonModule.FormStates(windowIndex).Loaded Then
+                    MelriZaCommonModule.ItemControllers(windowIndex).PrepareOperation()
+                    For Each control In MelriZaCommonModule.ControlCache(windowIndex).Values
                         If control.CtrlAggiornabile Then
                             Select Case control.tipo
                                 Case 6
-                                    Dim pot As MelriZa.Controllo_tipo_potenziometro = SharedState.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, potFound)
+                                    Dim pot As MelriZa.Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, potFound)
                                     If control.ComePotenziometroHaTabellaLaterale() Then
                                         pot.tabellaCollegatacaricataCorrettamente = False
                                         CalibrationTableTools.LoadSideTable(False, control, tableMode, False, False)
@@ -1815,14 +1815,14 @@ Namespace ApplicationRuntime
             Dim windowIndex As Short
             Dim control As CtrlWinClass
             Dim arrayFound As Boolean
-            For windowIndex = 0 To UBound(SharedState.FormStates)
-                If SharedState.FormStates(windowIndex).Loaded Then
-                    SharedState.ItemControllers(windowIndex).PrepareOperation()
-                    For Each control In SharedState.ControlCache(windowIndex).Values
+            For windowIndex = 0 To UBound(MelriZaCommonModule.FormStates)
+                If MelriZaCommonModule.FormStates(windowIndex).Loaded Then
+                    MelriZaCommonModule.ItemControllers(windowIndex).PrepareOperation()
+                    For Each control In MelriZaCommonModule.ControlCache(windowIndex).Values
                         If control.CtrlAggiornabile Then
                             Select Case control.tipo
                                 Case 104, 105
-                                    Dim calibrationArray As MelriZa.Controllo_tipo_CalibrationArray = SharedState.ItemControllers(control.windowindex).FindCalibrationArray(control.MyKeyInCollection, arrayFound)
+                                    Dim calibrationArray As MelriZa.Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(control.windowindex).FindCalibrationArray(control.MyKeyInCollection, arrayFound)
                                     calibrationArray.Stability = CType(0, ECTConst.ArrayStabilitylevels)
                                     calibrationArray.SetToolStripVettore(False)
                                     calibrationArray.SplitGridE2D.Visible = False
@@ -1892,7 +1892,7 @@ Namespace ApplicationRuntime
             Dim mainDeviceName As String = ""
             Dim baseFormName As String = ""
             Dim completeFormName As String = ""
-            AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(SharedState.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.FullPathDatabaseName, mainDeviceName, baseFormName, completeFormName)
+            AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(MelriZaCommonModule.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.FullPathDatabaseName, mainDeviceName, baseFormName, completeFormName)
             Dim rowIndex As Integer = -1
             Dim deviceTable As New DataTable
             deviceTable = AppContext.AppContext.DeviceCatalog.ExpandWithMultiDevice(AppContext.AppContext.DeviceCatalog.DevicesDataSet.Tables("Devices"))
@@ -1903,8 +1903,8 @@ Namespace ApplicationRuntime
                 End If
             Next
             If Not (rowIndex < 0) Then
-                SharedState.FormStates(windowIndex).Base.DeviceShortName_base = System.IO.Path.GetFileNameWithoutExtension(mainDeviceName)
-                SharedState.FormStates(windowIndex).Base.DeviceCompleFileName_full = baseFormName
+                MelriZaCommonModule.FormStates(windowIndex).Base.DeviceShortName_base = System.IO.Path.GetFileNameWithoutExtension(mainDeviceName)
+                MelriZaCommonModule.FormStates(windowIndex).Base.DeviceCompleFileName_full = baseFormName
             End If
         End Sub
 
@@ -1913,11 +1913,11 @@ Namespace ApplicationRuntime
         ''' LoadCalibrationInfo must be a DevIDVAR key.
         ''' </summary>
         Public Sub LoadDeviceParameters(ByVal windowIndex As Integer, ByVal windowTitle As String)
-            If Not SharedState.FormStates(windowIndex).Base.DeviceParametersOk Then
-                If SharedState.FormStates(windowIndex).Base.DeviceCompleFileName_full IsNot Nothing Then
-                    CalibrationLoader.LoadCalibrationInfo(SharedState.IsGridVisible, windowIndex, SharedState.FormStates(windowIndex).Base.DeviceCompleFileName_full, SharedState.FormStates(windowIndex).Base.DescriptorCategory, SharedState.FormStates(windowIndex).Base.Calibration1BasedIndex, SharedState.FormStates(windowIndex).Base, windowTitle)
-                    SharedState.FormStates(windowIndex).Base.Devicename = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(SharedState.FormStates(windowIndex).Base.Devicename).GetDeviceKeyWithOrWithoutMultiDeviceId()
-                    SharedState.FormStates(windowIndex).Base.ElfOriented = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(SharedState.FormStates(windowIndex).Base.Devicename).ElfOriented
+            If Not MelriZaCommonModule.FormStates(windowIndex).Base.DeviceParametersOk Then
+                If MelriZaCommonModule.FormStates(windowIndex).Base.DeviceCompleFileName_full IsNot Nothing Then
+                    CalibrationLoader.LoadCalibrationInfo(MelriZaCommonModule.IsGridVisible, windowIndex, MelriZaCommonModule.FormStates(windowIndex).Base.DeviceCompleFileName_full, MelriZaCommonModule.FormStates(windowIndex).Base.DescriptorCategory, MelriZaCommonModule.FormStates(windowIndex).Base.Calibration1BasedIndex, MelriZaCommonModule.FormStates(windowIndex).Base, windowTitle)
+                    MelriZaCommonModule.FormStates(windowIndex).Base.Devicename = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(windowIndex).Base.Devicename).GetDeviceKeyWithOrWithoutMultiDeviceId()
+                    MelriZaCommonModule.FormStates(windowIndex).Base.ElfOriented = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(windowIndex).Base.Devicename).ElfOriented
                 End If
             End If
         End Sub
@@ -1975,14 +1975,14 @@ Namespace ApplicationRuntime
                     If checkPassword Then
                         Dim passwordRequested As Boolean = False
                         Dim passwordChanged As Boolean = False
-                        If AppContext.AppContext.GridFilterService.Check_Parola_Tabelle(AppContext.AppContext.MainForm.Text, SharedState.IsGridVisible, AppContext.AppContext.Devices(0).ECTCommObj, deviceKey, startAddress.ReadOnlyAddressValue(), calibrationIndex, AppContext.AppContext.LanguageIndex, SharedState.OperatorName, False, passwordRequested, passwordChanged) Then
+                        If AppContext.AppContext.GridFilterService.Check_Parola_Tabelle(AppContext.AppContext.MainForm.Text, MelriZaCommonModule.IsGridVisible, AppContext.AppContext.Devices(0).ECTCommObj, deviceKey, startAddress.ReadOnlyAddressValue(), calibrationIndex, AppContext.AppContext.LanguageIndex, MelriZaCommonModule.OperatorName, False, passwordRequested, passwordChanged) Then
                             Dim wasPolling As Boolean = AppContext.AppContext.IsPollingEnabled
                             ' Polling is paused and the worker drained so the map is opened with
                             ' no background read running. The earlier polling state is then
                             ' restored.
                             AppContext.AppContext.IsPollingEnabled = False
                             WaitForPendingWorker()
-                            result = AppContext.AppContext.Devices(0).ECTCommObj.ApriMappa(deviceKey, password, calibrationIndex, SharedState.IsGridVisible)
+                            result = AppContext.AppContext.Devices(0).ECTCommObj.ApriMappa(deviceKey, password, calibrationIndex, MelriZaCommonModule.IsGridVisible)
                             CheckDescriptorCompatibility(windowIndex, deviceKey, category, calibrationIndex, startAddress, descriptor)
                             AppContext.AppContext.IsPollingEnabled = wasPolling
                             If passwordChanged Then ProcessAndWindowModule.CalibrationPasswordHasChanged(category, calibrationIndex, CalibrationNotifier.GetDisplayManagerWindowName())
@@ -1998,7 +1998,7 @@ Namespace ApplicationRuntime
         End Function
 
         Public Sub CheckDescriptorCompatibility(ByVal windowIndex As Integer, ByVal deviceKey As String, ByVal category As Short, ByVal calibrationIndex As Short, ByVal startAddress As AddressS, ByVal descriptor As String)
-            Dim deviceDataSet As DataSet = SharedState.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset
+            Dim deviceDataSet As DataSet = MelriZaCommonModule.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset
             Dim found As Boolean
             Dim descriptors As List(Of String)
             If deviceDataSet.Tables("CalibrationTypes").Columns.Contains("SelectorVariableOffset") Then
@@ -2015,7 +2015,7 @@ Namespace ApplicationRuntime
                     End Try
                 Next
             End If
-            descriptors = AppContext.AppContext.DescriptorService.GetCurrentDescriptorECU(SharedState.IsGridVisible, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, deviceKey, deviceDataSet, category, calibrationIndex, found)
+            descriptors = AppContext.AppContext.DescriptorService.GetCurrentDescriptorECU(MelriZaCommonModule.IsGridVisible, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, deviceKey, deviceDataSet, category, calibrationIndex, found)
             ' The warning appears only when the unit reports descriptors and none equals the
             ' expected descriptor in upper case. An empty list gives no warning.
             If descriptors.Count > 0 Then
@@ -2030,16 +2030,16 @@ Namespace ApplicationRuntime
         Public Sub ResolveChannelAddresses(ByVal windowIndex As Integer, ByRef control As CtrlWinClass, ByRef failedCount As Integer, ByRef resolvedCount As Integer)
             Select Case control.tipo
                 Case 2, 4, 103
-                    AppContext.AppContext.Devices(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(SharedState.IsGridVisible, control)
+                    AppContext.AppContext.Devices(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(MelriZaCommonModule.IsGridVisible, control)
                     ' A control marked unreadable counts as resolved even without a valid address.
-                    If Not control.VarAddressAndSize.AddressIsOk(SharedState.IsGridVisible) And Not control.VarAddressAndSize.VarSource.Illeggibile() Then
+                    If Not control.VarAddressAndSize.AddressIsOk(MelriZaCommonModule.IsGridVisible) And Not control.VarAddressAndSize.VarSource.Illeggibile() Then
                         failedCount += 1
                     Else
                         resolvedCount += 1
                     End If
                 Case 6
-                    AppContext.AppContext.Devices(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(SharedState.IsGridVisible, control)
-                    If Not control.VarAddressAndSize.AddressIsOk(SharedState.IsGridVisible) And Not control.VarAddressAndSize.VarSource.Illeggibile() Then
+                    AppContext.AppContext.Devices(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(MelriZaCommonModule.IsGridVisible, control)
+                    If Not control.VarAddressAndSize.AddressIsOk(MelriZaCommonModule.IsGridVisible) And Not control.VarAddressAndSize.VarSource.Illeggibile() Then
                         failedCount += 1
                     Else
                         resolvedCount += 1
@@ -2048,8 +2048,8 @@ Namespace ApplicationRuntime
                         KnobController.RecalculateKnobRange(windowIndex, control)
                     End If
                 Case 5
-                    AppContext.AppContext.Devices(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(SharedState.IsGridVisible, control)
-                    If Not control.VarAddressAndSize.AddressIsOk(SharedState.IsGridVisible) And Not control.VarAddressAndSize.VarSource.Illeggibile() Then
+                    AppContext.AppContext.Devices(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(MelriZaCommonModule.IsGridVisible, control)
+                    If Not control.VarAddressAndSize.AddressIsOk(MelriZaCommonModule.IsGridVisible) And Not control.VarAddressAndSize.VarSource.Illeggibile() Then
                         failedCount += 1
                     Else
                         resolvedCount += 1
@@ -2065,7 +2065,7 @@ Namespace ApplicationRuntime
         ''' </summary>
         Public Function GetCalibrationAddress(ByVal ownerForm As Form, ByVal control As CtrlWinClass) As AddressS
             Dim windowTitle As String = CalibrationTools.GetWindowTitle(control)
-            Return ResolveDeviceAddress(ownerForm, control.windowindex, SharedState.FormStates(control.windowindex).Base.DeviceCompleFileName_full, SharedState.FormStates(control.windowindex).Base.DescriptorCategory, SharedState.FormStates(control.windowindex).Base.Descriptor, SharedState.FormStates(control.windowindex).Base.Calibration1BasedIndex, control.DbMisBasePuro_get(), False, windowTitle)
+            Return ResolveDeviceAddress(ownerForm, control.windowindex, MelriZaCommonModule.FormStates(control.windowindex).Base.DeviceCompleFileName_full, MelriZaCommonModule.FormStates(control.windowindex).Base.DescriptorCategory, MelriZaCommonModule.FormStates(control.windowindex).Base.Descriptor, MelriZaCommonModule.FormStates(control.windowindex).Base.Calibration1BasedIndex, control.DbMisBasePuro_get(), False, windowTitle)
         End Function
 
         ''' <summary>
@@ -2125,14 +2125,14 @@ Namespace ApplicationRuntime
                 ' filter.
                 rows = deviceDataSet.Tables("MemoryMap").Select("CalibrationType = " & Trim(Str(category)))
                 baseAddress = New AddressS
-                If rows.Length > 0 Then baseAddress = AppContext.AppContext.Devices(0).ECTCommObj.Get_XA_AMMStartAddress(SharedState.IsGridVisible, deviceKey, rows(0), "XA_AMMStartAddress")
+                If rows.Length > 0 Then baseAddress = AppContext.AppContext.Devices(0).ECTCommObj.Get_XA_AMMStartAddress(MelriZaCommonModule.IsGridVisible, deviceKey, rows(0), "XA_AMMStartAddress")
                 ' With fewer MemoryMap rows than calibrationIndex, the address stays initialized
                 ' and invalid, and nothing is cached.
                 If rows.Length > calibrationIndex - 1 Then
                     If calibrationIndex - 1 = 0 Then
                         address = CType(baseAddress.Clone(), AddressS)
                     Else
-                        address = AppContext.AppContext.Devices(0).ECTCommObj.Get_XA_AMMStartAddress(SharedState.IsGridVisible, deviceKey, rows(calibrationIndex - 1), "XA_AMMStartAddress")
+                        address = AppContext.AppContext.Devices(0).ECTCommObj.Get_XA_AMMStartAddress(MelriZaCommonModule.IsGridVisible, deviceKey, rows(calibrationIndex - 1), "XA_AMMStartAddress")
                     End If
                 End If
                 If address.IsOK() Then
@@ -2146,16 +2146,16 @@ Namespace ApplicationRuntime
                     End Select
                     Dim passwordField As String = AppContext.AppContext.Devices(0).ECTCommObj.ContenutoCampoGetPassSt(deviceDataSet)
                     Dim csiField As String = AppContext.AppContext.Devices(0).ECTCommObj.ContenutoCampoCsiFromOpenedDatabase(deviceDataSet)
-                    If SharedState.IsGridVisible And passwordField <> "" Then
+                    If MelriZaCommonModule.IsGridVisible And passwordField <> "" Then
                         Dim tableStart As New AddressS
-                        tableStart = AppContext.AppContext.Devices(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(SharedState.IsGridVisible, deviceKey, "", "", EvneZa.ContenutoCampoStpp(csiField), contentIndex)
+                        tableStart = AppContext.AppContext.Devices(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(MelriZaCommonModule.IsGridVisible, deviceKey, "", "", EvneZa.ContenutoCampoStpp(csiField), contentIndex)
                         Dim addressOffset As Long
                         Dim flagAddress As AddressS
                         Dim passwordFlag As Boolean
                         If Not tableStart.IsOK() Then
                             If Not silent Then
                                 Dim noArgs() As String = New String() {}
-                                MessageBoxHelper.ShowMessage(AppContext.AppContext.OwnerForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageIndex, SharedState.OperatorName, MsgBoxStyle.OkOnly, 32, noArgs)
+                                MessageBoxHelper.ShowMessage(AppContext.AppContext.OwnerForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageIndex, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 32, noArgs)
                             End If
                             deviceDataSet.Dispose()
                             Return address
@@ -2183,7 +2183,7 @@ Namespace ApplicationRuntime
 
         Public Sub UpdateGaugeChannels(ByVal windowIndex As Short)
             Dim control As CtrlWinClass
-            For Each control In SharedState.ControlCache(windowIndex).Values
+            For Each control In MelriZaCommonModule.ControlCache(windowIndex).Values
                 If control.tipo = 5 Then ComputeGaugeScale(windowIndex, control)
             Next
         End Sub
@@ -2251,7 +2251,7 @@ Namespace ApplicationRuntime
             ' The minor tick is one fifth of the major tick, for example 0.4 for a major tick of
             ' 2.
             minorTick = majorTick / 5
-            SharedState.ItemControllers(windowIndex).SetGaugeRange(control, minimum, maximum, divider, gaugeDelay, minorTick, majorTick)
+            MelriZaCommonModule.ItemControllers(windowIndex).SetGaugeRange(control, minimum, maximum, divider, gaugeDelay, minorTick, majorTick)
         End Sub
 
     End Module

@@ -37,7 +37,7 @@ Module CalibrationLoader
         deviceindex = AppContext.AppContext.DeviceCatalog.GetDevice_MainIndex(NomeDevice)
         If deviceindex < 0 Then Exit Sub
         'Sistema path e nome del dbase selezionato come sorgente dati.
-        If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowindex).setCurrentDtb(AppContext.AppContext.ApplicationPath,
+        If MelriZaCommonModule.FormStates(windowindex).setCurrentDtb(AppContext.AppContext.ApplicationPath,
                                   AppContext.AppContext.DevicesPath,
                                   NomeDevice,
                                   AppContext.AppContext.DeviceCatalog
@@ -47,21 +47,21 @@ Module CalibrationLoader
         Call TalvaLor.DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog,
                                                    AppContext.AppContext.Channels(0).ECTCommObj,
                                                    ClientHelpers.ClientUtilityModule.DeviceKeyList,
-                                                   W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible,
+                                                   MelriZaCommonModule.IsGridVisible,
                                                    Exists,
                                                    True,
                                                    True,
-                                                   W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset,
-                                                   W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted,
+                                                   MelriZaCommonModule.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset,
+                                                   MelriZaCommonModule.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted,
                                                    NomeDevice, Filename)
-        AppContext.AppContext.Channels(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, Filename, True, True)
-        CalibrationInfoType.ContenutoCampoPerAperturaMappa = AppContext.AppContext.Channels(0).ECTCommObj.ContenutoCampoGetPassSt(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
-        CalibrationInfoType.ContenutoCampoMapDcp = AppContext.AppContext.Channels(0).ECTCommObj.ContenutoCampoCsiFromOpenedDatabase(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
+        AppContext.AppContext.Channels(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(MelriZaCommonModule.IsGridVisible, Filename, True, True)
+        CalibrationInfoType.ContenutoCampoPerAperturaMappa = AppContext.AppContext.Channels(0).ECTCommObj.ContenutoCampoGetPassSt(MelriZaCommonModule.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
+        CalibrationInfoType.ContenutoCampoMapDcp = AppContext.AppContext.Channels(0).ECTCommObj.ContenutoCampoCsiFromOpenedDatabase(MelriZaCommonModule.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
         CalibrationInfoType.DescriptorCategory = DescriptorCategory
 
         ' Rows for this category are sorted by Counter, so dati_documento(0) is the lowest-counter
         ' row and gives the table 1 start address.
-        dati_documento = W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("MemoryMap").Select("CalibrationType=" & Str(CalibrationInfoType.DescriptorCategory), "Counter ASC")
+        dati_documento = MelriZaCommonModule.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("MemoryMap").Select("CalibrationType=" & Str(CalibrationInfoType.DescriptorCategory), "Counter ASC")
         ' Empty arrays, not Nothing, so the Length checks below work even if the call leaves them
         ' unchanged.
         downloadRows = New System.Data.DataRow(-1) {}
@@ -83,7 +83,7 @@ Module CalibrationLoader
         ' 3 rows it accepts 1 to 3, read as indices 0 to 2 below.
         If (editableRows.Length < selected_table) Then
             Dim messageParameters() As String = {Str(selected_table)}
-            MsgRetValue = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.ApplicationPath, AppContext.AppContext.LanguageIndex, AppContext.AppContext.MessageSource, W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName, MsgBoxStyle.OkOnly, 31, messageParameters)
+            MsgRetValue = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.ApplicationPath, AppContext.AppContext.LanguageIndex, AppContext.AppContext.MessageSource, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 31, messageParameters)
             Exit Sub
         End If
 
@@ -119,7 +119,7 @@ Module CalibrationLoader
             ' loading stops.
             If Not CalibrationInfoType.IndirizzoAssolutoWwTab1.IsOK Then
                 Dim messageParameters(-1) As String
-                MsgRetValue = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.ApplicationPath, AppContext.AppContext.LanguageIndex, AppContext.AppContext.MessageSource, W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName, MsgBoxStyle.OkOnly, 32, messageParameters)
+                MsgRetValue = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.ApplicationPath, AppContext.AppContext.LanguageIndex, AppContext.AppContext.MessageSource, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 32, messageParameters)
                 Exit Sub
             End If
             ' The write-word address sits at a fixed offset below the table start; the offset from
@@ -144,13 +144,13 @@ Module CalibrationLoader
             reset = False
 
             If AppContext.AppContext.GridFilterService.Check_Parola_Tabelle(DirectCast(AppContext.AppContext.MainWindow, Form).Text,
-                               W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible,
+                               MelriZaCommonModule.IsGridVisible,
                                AppContext.AppContext.Channels(0).ECTCommObj,
                                Filename,
                                CalibrationInfoType.IndirizzoAssolutoWwTabSelezionata.ReadOnlyAddressValue(),
                                selected_table,
                                AppContext.AppContext.MessageSource,
-                               W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName,
+                               MelriZaCommonModule.OperatorName,
                                False,
                                first_check_attivation,
                                reset) Then

@@ -10,7 +10,7 @@ Module CalibrationNotifier
     ''' literal.
     ''' </summary>
     Public Function GetDisplayManagerWindowName() As String 'creazione stringa nome SharedWindowMessageManager
-        Return "EFI_ECTDN_DISPLAY_MSG_MANAGER"
+        Return "ELVENO_ECTDN_DISPLAY_MSG_MANAGER"
     End Function
     Public Sub NotifyMainMenu(b As Integer)
         Dim hWnd As IntPtr
@@ -44,22 +44,22 @@ Module CalibrationNotifier
             Case 2
                 hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_CALIBRATION_MSG_MANAGER")
                 If hWnd <> 0 Then
-                    PostMessageA(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_LANGUAGE, W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel, 0)
+                    PostMessageA(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_LANGUAGE, MelriZaCommonModule.ThresholdLevel, 0)
                 End If
             Case 3
                 hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_DISPLAY_MSG_MANAGER")
                 If hWnd <> 0 Then
-                    PostMessageA(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_LANGUAGE, W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel, 0)
+                    PostMessageA(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_LANGUAGE, MelriZaCommonModule.ThresholdLevel, 0)
                 End If
             Case 4
                 hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_DEVICEEDITOR_MSG_MANAGER")
                 If hWnd <> 0 Then
-                    PostMessageA(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_LANGUAGE, W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel, 0)
+                    PostMessageA(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_LANGUAGE, MelriZaCommonModule.ThresholdLevel, 0)
                 End If
             Case 5
                 hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_PROGRAMMER_MSG_MANAGER")
                 If hWnd <> 0 Then
-                    PostMessageA(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_LANGUAGE, W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel, 0)
+                    PostMessageA(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_LANGUAGE, MelriZaCommonModule.ThresholdLevel, 0)
                 End If
         End Select
     End Sub
@@ -73,7 +73,7 @@ Module CalibrationNotifier
 
         ' Nothing is refreshed unless the grid is visible, so the later FullAddressProperty and
         ' VariableDesignedSize calls always receive True.
-        If Not W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible Then Exit Sub
+        If Not MelriZaCommonModule.IsGridVisible Then Exit Sub
 
         ' Device name and descriptor are trimmed and upper-cased so they match the form's file
         ' name, taken without extension, regardless of case.
@@ -95,30 +95,30 @@ Module CalibrationNotifier
 
         Dim index As Short
         ' Unloaded slots are skipped; ControlCache is indexed in step with FormStates.
-        For index = 0 To CType(UBound(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates), Short)
+        For index = 0 To CType(UBound(MelriZaCommonModule.FormStates), Short)
 
-            If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).Loaded Then
-                Select Case W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).Sottomodalita_comunicazione
+            If MelriZaCommonModule.FormStates(index).Loaded Then
+                Select Case MelriZaCommonModule.FormStates(index).Sottomodalita_comunicazione
                     Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE
-                        If IO.Path.GetFileNameWithoutExtension(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).Base.DeviceCompleFileName_full).Trim.ToUpper = deviceName Then
-                            If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).Base.DescriptorCategory = calibrationIndex Then
-                                If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).Base.Calibration1BasedIndex = calibrationType Then
-                                    For Each c As TalvaLor.CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.AppState.ControlCache(index).Values
+                        If IO.Path.GetFileNameWithoutExtension(MelriZaCommonModule.FormStates(index).Base.DeviceCompleFileName_full).Trim.ToUpper = deviceName Then
+                            If MelriZaCommonModule.FormStates(index).Base.DescriptorCategory = calibrationIndex Then
+                                If MelriZaCommonModule.FormStates(index).Base.Calibration1BasedIndex = calibrationType Then
+                                    For Each c As TalvaLor.CtrlWinClass In MelriZaCommonModule.ControlCache(index).Values
                                         If c.CtrlAggiornabile Then
                                             Dim controlType As Short
                                             controlType = c.tipo
                                             Select Case controlType
                                                 Case 104, 105
                                                     Dim controlGuid As String
-                                                    controlGuid = New String(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).CalibrazionePassaggio.ECTObjectGUID)
+                                                    controlGuid = New String(MelriZaCommonModule.FormStates(index).CalibrazionePassaggio.ECTObjectGUID)
                                                     controlGuid = controlGuid.Trim
                                                     ' A form holding the same object GUID as the sender
                                                     ' is not refreshed. For types 104 and 105 the GUID
                                                     ' comes from the form state, not from the control.
                                                     If controlGuid <> objectGuid Then
-                                                        Dim LeggiDatiArrayElementValuesDataRow As DataRow = W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).CalibrationArrayElementValuesDataRow
+                                                        Dim LeggiDatiArrayElementValuesDataRow As DataRow = MelriZaCommonModule.FormStates(index).CalibrationArrayElementValuesDataRow
 
-                                                        Dim FormDisplayModeIniz As UInt64 = W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue
+                                                        Dim FormDisplayModeIniz As UInt64 = MelriZaCommonModule.FormStates(index).Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue
 
                                                         Dim OffsetString As String = CStr(LeggiDatiArrayElementValuesDataRow.Item("OffsetByte"))
                                                         Dim trovatoDummy As Boolean = False
@@ -139,7 +139,7 @@ Module CalibrationNotifier
                                                         ' is reread.
                                                         If (woA5lnrLJgb8DW7wwbYh.MessageBoxHelper.IsBetween(IIniz, changedStart, IFin) Or woA5lnrLJgb8DW7wwbYh.MessageBoxHelper.IsBetween(IIniz, (changedStart + changedSize - 1), IFin)) Then
                                                             Dim trovato As Boolean
-                                                            Dim Tabella_Array As Controllo_tipo_CalibrationArray = W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(c.windowindex).GetCalibrationArray(c.MyKeyInCollection, trovato)
+                                                            Dim Tabella_Array As Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(c.windowindex).GetCalibrationArray(c.MyKeyInCollection, trovato)
                                                             If trovato Then
                                                                 ' A table at minimum stability is raised to medium
                                                                 ' before it is reread. If it is still at minimum
@@ -167,11 +167,11 @@ Module CalibrationNotifier
                                                     controlGuid = New String(c.CalibrazionePassaggio.ECTObjectGUID)
                                                     controlGuid = controlGuid.Trim
                                                     If controlGuid <> objectGuid Then
-                                                        Dim LeggiDatiArrayElementValuesDataRow As DataRow = W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).CalibrationArrayElementValuesDataRow
+                                                        Dim LeggiDatiArrayElementValuesDataRow As DataRow = MelriZaCommonModule.FormStates(index).CalibrationArrayElementValuesDataRow
                                                         ' The variable's range runs from its full address to
                                                         ' address + designed size - 1.
-                                                        Dim IIniz As UInt64 = c.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).ReadOnlyAddressValue
-                                                        Dim IFin As UInt64 = CType(c.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).ReadOnlyAddressValue + c.VarAddressAndSize.VarSource.VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible) - 1, UInt64)
+                                                        Dim IIniz As UInt64 = c.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue
+                                                        Dim IFin As UInt64 = CType(c.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue + c.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible) - 1, UInt64)
                                                         LeggiDatiArrayElementValuesDataRow = Nothing
                                                         If (woA5lnrLJgb8DW7wwbYh.MessageBoxHelper.IsBetween(IIniz, changedStart, IFin) Or woA5lnrLJgb8DW7wwbYh.MessageBoxHelper.IsBetween(IIniz, (changedStart + changedSize - 1), IFin)) Then
                                                             ' Switches the variable to continuous reading and
@@ -188,7 +188,7 @@ Module CalibrationNotifier
                             End If
                         End If
                     Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY
-                        For Each c As TalvaLor.CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.AppState.ControlCache(index).Values
+                        For Each c As TalvaLor.CtrlWinClass In MelriZaCommonModule.ControlCache(index).Values
                             If c.CtrlAggiornabile Then
                                 If c.tipo = 6 Then
                                     Dim controlGuid As String
@@ -199,7 +199,7 @@ Module CalibrationNotifier
                                         ' shown and the change has calibration type 1.
                                         If c.StoreMapVisibility And calibrationType = 1 Then
                                             Dim trovatoPotenziometro As Boolean
-                                            Dim tabella As Controllo_tipo_potenziometro = W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(index).GetPotentiometer(c.MyKeyInCollection, trovatoPotenziometro)
+                                            Dim tabella As Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(index).GetPotentiometer(c.MyKeyInCollection, trovatoPotenziometro)
                                             ' A zero-size data row has no range to test.
                                             If tabella.DataRow_Size > 0 Then
                                                 Dim IIniz As UInt64 = CType(tabella.iniziotabella + tabella.DataRow_OffsetByte, UInt64)
@@ -313,17 +313,17 @@ Module CalibrationNotifier
     'Inizio per cambio stato edit
     Public Sub SyncCalibrationTickAndIndex(ByVal b As CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione)
         Dim index As Short
-        For index = 0 To CType(UBound(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates), Short)
-            If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).Loaded Then
-                Select Case W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).Sottomodalita_comunicazione
+        For index = 0 To CType(UBound(MelriZaCommonModule.FormStates), Short)
+            If MelriZaCommonModule.FormStates(index).Loaded Then
+                Select Case MelriZaCommonModule.FormStates(index).Sottomodalita_comunicazione
                     Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE
-                        Dim isSame As Boolean = CalneZa.EvneZa.UguaglianzaDatiEditazioneCalibrazione(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).CalibrazionePassaggio, b)
+                        Dim isSame As Boolean = CalneZa.EvneZa.UguaglianzaDatiEditazioneCalibrazione(MelriZaCommonModule.FormStates(index).CalibrazionePassaggio, b)
                         If isSame Then
-                            W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).CalibrazionePassaggio.StartTick = b.StartTick
-                            W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).CalibrazionePassaggio.Index = b.Index
+                            MelriZaCommonModule.FormStates(index).CalibrazionePassaggio.StartTick = b.StartTick
+                            MelriZaCommonModule.FormStates(index).CalibrazionePassaggio.Index = b.Index
                         End If
                     Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY
-                        For Each c As TalvaLor.CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.AppState.ControlCache(index).Values
+                        For Each c As TalvaLor.CtrlWinClass In MelriZaCommonModule.ControlCache(index).Values
                             If c.CtrlAggiornabile Then
                                 Dim controlType As Short
                                 controlType = c.tipo

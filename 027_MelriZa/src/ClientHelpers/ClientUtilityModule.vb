@@ -44,7 +44,7 @@ Namespace ClientHelpers
             Dim glowColor As eToastGlowColor = CType(2, eToastGlowColor)
             ToastNotification.ToastBackColor = Color.Orange
             ToastNotification.ToastForeColor = Color.DarkBlue
-            Dim toastFont As Font = New Font("Microsoft Sans Serif", FontModule.GetCustomFontSize(AppState.ZoomFactor))
+            Dim toastFont As Font = New Font("Microsoft Sans Serif", FontModule.GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
             ToastNotification.ToastFont = toastFont
             Dim position As eToastPosition = eToastPosition.BottomCenter
             ' Display time is 50 ms per character; a 40-character message stays 2000 ms.
@@ -54,18 +54,18 @@ Namespace ClientHelpers
         Public Sub RememberDevice(strDevice As String)
             ' An empty name leaves the current device and the registry entries unchanged.
             If strDevice <> "" Then
-                AppState.CurrentConfig.DeviceBaseKey = AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(strDevice)
+                MelriZaCommonModule.CurrentConfig.DeviceBaseKey = AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(strDevice)
                 Dim strMainDevice As String = ""
                 Dim strBaseForm As String = ""
                 Dim strCompleteForm As String = ""
                 AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(strDevice, strMainDevice, strBaseForm, strCompleteForm)
                 ' DeviceFilePath must be set first because the complete name is derived from it.
                 ' For example, a base form "C:\dev\ABC.xml" gives "ABC".
-                AppState.CurrentConfig.DeviceFilePath = strBaseForm
-                AppState.CurrentConfig.DeviceCompleteName = Path.GetFileNameWithoutExtension(AppState.CurrentConfig.DeviceFilePath)
+                MelriZaCommonModule.CurrentConfig.DeviceFilePath = strBaseForm
+                MelriZaCommonModule.CurrentConfig.DeviceCompleteName = Path.GetFileNameWithoutExtension(MelriZaCommonModule.CurrentConfig.DeviceFilePath)
                 ' The registry is written only after the in-memory configuration is updated.
-                AppContext.AppContext.DeviceCatalog.MemorizzaDeviceBaseInRegistro_WITHMultiDeviceId(AppState.CurrentConfig.DeviceBaseKey)
-                AppContext.AppContext.DeviceCatalog.MemorizzaDeviceCompletoInRegistro_WITHMultiDeviceId(AppState.CurrentConfig.DeviceCompleteName)
+                AppContext.AppContext.DeviceCatalog.MemorizzaDeviceBaseInRegistro_WITHMultiDeviceId(MelriZaCommonModule.CurrentConfig.DeviceBaseKey)
+                AppContext.AppContext.DeviceCatalog.MemorizzaDeviceCompletoInRegistro_WITHMultiDeviceId(MelriZaCommonModule.CurrentConfig.DeviceCompleteName)
             End If
         End Sub
 

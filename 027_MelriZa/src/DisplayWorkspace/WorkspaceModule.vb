@@ -62,8 +62,8 @@ Module WorkspaceModule
     ''' the flag is set. The tick count is updated even when there is no file to apply.
     ''' </summary>
     Public Sub ApplyPendingWorkspace()
-        If SharedState.AutoScroll Then
-            SharedState.AutoScroll = False
+        If MelriZaCommonModule.AutoScroll Then
+            MelriZaCommonModule.AutoScroll = False
             Dim sNomeFile As String = GetExportFilePath()
             If File.Exists(sNomeFile) Then
                 Dim sTempString As String
@@ -105,7 +105,7 @@ Module WorkspaceModule
         If (Right$(sFileUSR, 1) = "\") Then
             sFileUSR = Left$(sFileUSR, Len(sFileUSR) - 1)
         End If
-        Dim xUserControlTabContainer As UserControlTabContainer = SharedState.FixedPageContainer
+        Dim xUserControlTabContainer As UserControlTabContainer = MelriZaCommonModule.FixedPageContainer
         Dim ds As New DataSet
         ds.DataSetName = "Display_WorkSpace"
         '--------------------------------------------------------------------------------------------------------------------
@@ -187,10 +187,10 @@ Module WorkspaceModule
         End With
 
         'Contenuto finestre grafiche / carattere
-        For intCounter As Integer = 0 To UBound(SharedState.FormStates, 1)
-            If SharedState.FormStates(intCounter).Loaded Then
-                If SharedState.ItemControllers(intCounter).IsOpen Then
-                    Select Case SharedState.FormStates(intCounter).Sottomodalita_comunicazione
+        For intCounter As Integer = 0 To UBound(MelriZaCommonModule.FormStates, 1)
+            If MelriZaCommonModule.FormStates(intCounter).Loaded Then
+                If MelriZaCommonModule.ItemControllers(intCounter).IsOpen Then
+                    Select Case MelriZaCommonModule.FormStates(intCounter).Sottomodalita_comunicazione
                         Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_VISUALIZZAZIONE, _
                             DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CARATTERE
                             Try
@@ -199,7 +199,7 @@ Module WorkspaceModule
                                     .Rows.Add()
                                     dr = .Rows(.Rows.Count - 1)
                                     dr("barIndex") = xUserControlTabContainer.GetBarIndexFromWindowIndex(intCounter)
-                                    Dim sTempPath As String = SharedState.ItemControllers(intCounter).GetFormPath()
+                                    Dim sTempPath As String = MelriZaCommonModule.ItemControllers(intCounter).GetFormPath()
                                     Dim sTempName As String = ""
                                     Dim pathSplit() As String
                                     ' The name is the last segment of the form path. A path
@@ -219,20 +219,20 @@ Module WorkspaceModule
                                     ' 9 - 15 = 12, and Mid from 16 for 12 chars yields
                                     ' "\Plant\Line1". Zero or less means the window sits directly
                                     ' under the user folder, so an empty path is written.
-                                    Dim RelativePath As Integer = Len(SharedState.FormStates(intCounter).Databasepath) - Len("\" & sTempFileName) - Len(sFileUSR)
+                                    Dim RelativePath As Integer = Len(MelriZaCommonModule.FormStates(intCounter).Databasepath) - Len("\" & sTempFileName) - Len(sFileUSR)
                                     If RelativePath > 0 Then
-                                        dr("DisplayRelativePath") = Mid$(SharedState.FormStates(intCounter).Databasepath, Len(sFileUSR) + 1, RelativePath)
+                                        dr("DisplayRelativePath") = Mid$(MelriZaCommonModule.FormStates(intCounter).Databasepath, Len(sFileUSR) + 1, RelativePath)
                                     Else
                                         dr("DisplayRelativePath") = ""
                                     End If
                                     dr("DisplayName") = sTempName
                                     ' Window states are stored as numbers and mapped back with
                                     ' NumeroInWindowState on load.
-                                    dr("WindowState") = ProcessAndWindowModule.WindowStateInNumero(SharedState.ItemControllers(intCounter).GetWindowState())
-                                    dr("Left") = SharedState.ItemControllers(intCounter).GetLeft()
-                                    dr("Top") = SharedState.ItemControllers(intCounter).GetTop()
-                                    dr("Right") = SharedState.ItemControllers(intCounter).GetRight()
-                                    dr("Bottom") = SharedState.ItemControllers(intCounter).GetBottom()
+                                    dr("WindowState") = ProcessAndWindowModule.WindowStateInNumero(MelriZaCommonModule.ItemControllers(intCounter).GetWindowState())
+                                    dr("Left") = MelriZaCommonModule.ItemControllers(intCounter).GetLeft()
+                                    dr("Top") = MelriZaCommonModule.ItemControllers(intCounter).GetTop()
+                                    dr("Right") = MelriZaCommonModule.ItemControllers(intCounter).GetRight()
+                                    dr("Bottom") = MelriZaCommonModule.ItemControllers(intCounter).GetBottom()
                                 End With
                             Catch ex As Exception
                                 CommonModuleAC.SuperDebugPrint("catch")
@@ -244,7 +244,7 @@ Module WorkspaceModule
                                     .Rows.Add()
                                     dr = .Rows(.Rows.Count - 1)
                                     dr("barIndex") = xUserControlTabContainer.GetBarIndexFromWindowIndex(intCounter)
-                                    Dim sTempPath As String = SharedState.ItemControllers(intCounter).GetFormPath()
+                                    Dim sTempPath As String = MelriZaCommonModule.ItemControllers(intCounter).GetFormPath()
                                     Dim sTempName As String = ""
                                     Dim pathSplit() As String
                                     pathSplit = Split(sTempPath, "\")
@@ -258,18 +258,18 @@ Module WorkspaceModule
                                     ' takes away the same four characters as the ".CWD" folder
                                     ' that the load rebuilds. A longer or shorter extension would
                                     ' move the cut and corrupt every saved relative path.
-                                    Dim RelativePath As Integer = Len(SharedState.FormStates(intCounter).Databasepath) - Len("\" & sTempFileName) - Len(sFileUSR)
+                                    Dim RelativePath As Integer = Len(MelriZaCommonModule.FormStates(intCounter).Databasepath) - Len("\" & sTempFileName) - Len(sFileUSR)
                                     If RelativePath > 0 Then
-                                        dr("DisplayCalibrationRelativePath") = Mid$(SharedState.FormStates(intCounter).Databasepath, Len(sFileUSR) + 1, RelativePath)
+                                        dr("DisplayCalibrationRelativePath") = Mid$(MelriZaCommonModule.FormStates(intCounter).Databasepath, Len(sFileUSR) + 1, RelativePath)
                                     Else
                                         dr("DisplayCalibrationRelativePath") = ""
                                     End If
                                     dr("DisplayCalibrationName") = sTempName
-                                    dr("WindowState") = ProcessAndWindowModule.WindowStateInNumero(SharedState.ItemControllers(intCounter).GetWindowState())
-                                    dr("Left") = SharedState.ItemControllers(intCounter).GetLeft()
-                                    dr("Top") = SharedState.ItemControllers(intCounter).GetTop()
-                                    dr("Right") = SharedState.ItemControllers(intCounter).GetRight()
-                                    dr("Bottom") = SharedState.ItemControllers(intCounter).GetBottom()
+                                    dr("WindowState") = ProcessAndWindowModule.WindowStateInNumero(MelriZaCommonModule.ItemControllers(intCounter).GetWindowState())
+                                    dr("Left") = MelriZaCommonModule.ItemControllers(intCounter).GetLeft()
+                                    dr("Top") = MelriZaCommonModule.ItemControllers(intCounter).GetTop()
+                                    dr("Right") = MelriZaCommonModule.ItemControllers(intCounter).GetRight()
+                                    dr("Bottom") = MelriZaCommonModule.ItemControllers(intCounter).GetBottom()
                                 End With
                             Catch ex As Exception
                                 CommonModuleAC.SuperDebugPrint("catch")
@@ -371,7 +371,7 @@ Module WorkspaceModule
             dr = .Rows(.Rows.Count - 1)
             dr("ID") = "Display"
             ' The OnLine column carries the grid visibility.
-            dr("OnLine") = SharedState.IsGridVisible
+            dr("OnLine") = MelriZaCommonModule.IsGridVisible
             dr("WindowState") = ProcessAndWindowModule.WindowStateInNumero(AppContext.AppContext.MainForm.WindowState)
             dr("Left") = AppContext.AppContext.MainForm.Left
             dr("Right") = AppContext.AppContext.MainForm.Right
@@ -398,7 +398,7 @@ Module WorkspaceModule
 
                     ' Bars and layouts exist only in docked mode (LastErrorCode = 1). Otherwise
                     ' BarCount and Layout stay empty for this page.
-                    If SharedState.LastErrorCode = 1 Then
+                    If MelriZaCommonModule.LastErrorCode = 1 Then
                         'Se non giro in docked tabs non ho barre e non bisogna esaminare il layout
                         Try
                             Dim xUserControlTabContainer As UserControlTabContainer
@@ -435,15 +435,15 @@ Module WorkspaceModule
         With ds.Tables("DisplayCalibrationContents")
             .Rows.Clear()
         End With
-        For intCounter As Integer = 0 To UBound(SharedState.FormStates, 1)
-            If SharedState.FormStates(intCounter).Loaded Then
-                Select Case SharedState.FormStates(intCounter).Sottomodalita_comunicazione
+        For intCounter As Integer = 0 To UBound(MelriZaCommonModule.FormStates, 1)
+            If MelriZaCommonModule.FormStates(intCounter).Loaded Then
+                Select Case MelriZaCommonModule.FormStates(intCounter).Sottomodalita_comunicazione
                     Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_VISUALIZZAZIONE, _
                         DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CARATTERE
                         ' Windows on the hidden tab go to DisplayFloatingContents without a
                         ' PageIndex or BarIndex. All other windows keep their page and, in docked
                         ' mode, their bar.
-                        If SharedState.ItemControllers(intCounter).PageName <> MainWindowModule.GetHiddenTabName() Then
+                        If MelriZaCommonModule.ItemControllers(intCounter).PageName <> MainWindowModule.GetHiddenTabName() Then
                             '----------------------------------------------------------------------------------------------------------------------------------
                             Try
                                 With ds.Tables("DisplayContents")
@@ -452,13 +452,13 @@ Module WorkspaceModule
                                     dr = .Rows(.Rows.Count - 1)
                                     ' PageIndex is the position in the full tab strip. On import
                                     ' it is used directly as an index into MainTabStrip.Tabs.
-                                    dr("PageIndex") = CalibrationTools.FindTabIndexByName(SharedState.ItemControllers(intCounter).PageName)
-                                    If SharedState.LastErrorCode = 1 Then
+                                    dr("PageIndex") = CalibrationTools.FindTabIndexByName(MelriZaCommonModule.ItemControllers(intCounter).PageName)
+                                    If MelriZaCommonModule.LastErrorCode = 1 Then
                                         Dim xUserControlTabContainer As UserControlTabContainer
-                                        xUserControlTabContainer = CalibrationTools.FindPageByKey(SharedState.ItemControllers(intCounter).PageName)
+                                        xUserControlTabContainer = CalibrationTools.FindPageByKey(MelriZaCommonModule.ItemControllers(intCounter).PageName)
                                         dr("barIndex") = xUserControlTabContainer.GetBarIndexFromWindowIndex(intCounter)
                                     End If
-                                    Dim sTempPath As String = SharedState.ItemControllers(intCounter).GetFormPath()
+                                    Dim sTempPath As String = MelriZaCommonModule.ItemControllers(intCounter).GetFormPath()
                                     Dim sTempName As String = ""
                                     Dim pathSplit() As String
                                     pathSplit = Split(sTempPath, "\")
@@ -468,18 +468,18 @@ Module WorkspaceModule
                                         sTempName = sTempPath
                                     End If
                                     Dim sTempFileName As String = sTempName & ".WIN"
-                                    Dim RelativePath As Integer = Len(SharedState.FormStates(intCounter).Databasepath) - Len("\" & sTempFileName) - Len(sFileUSR)
+                                    Dim RelativePath As Integer = Len(MelriZaCommonModule.FormStates(intCounter).Databasepath) - Len("\" & sTempFileName) - Len(sFileUSR)
                                     If RelativePath > 0 Then
-                                        dr("DisplayRelativePath") = Mid$(SharedState.FormStates(intCounter).Databasepath, Len(sFileUSR) + 1, RelativePath)
+                                        dr("DisplayRelativePath") = Mid$(MelriZaCommonModule.FormStates(intCounter).Databasepath, Len(sFileUSR) + 1, RelativePath)
                                     Else
                                         dr("DisplayRelativePath") = ""
                                     End If
                                     dr("DisplayName") = sTempName
-                                    dr("WindowState") = ProcessAndWindowModule.WindowStateInNumero(SharedState.ItemControllers(intCounter).GetWindowState())
-                                    dr("Left") = SharedState.ItemControllers(intCounter).GetLeft()
-                                    dr("Top") = SharedState.ItemControllers(intCounter).GetTop()
-                                    dr("Right") = SharedState.ItemControllers(intCounter).GetRight()
-                                    dr("Bottom") = SharedState.ItemControllers(intCounter).GetBottom()
+                                    dr("WindowState") = ProcessAndWindowModule.WindowStateInNumero(MelriZaCommonModule.ItemControllers(intCounter).GetWindowState())
+                                    dr("Left") = MelriZaCommonModule.ItemControllers(intCounter).GetLeft()
+                                    dr("Top") = MelriZaCommonModule.ItemControllers(intCounter).GetTop()
+                                    dr("Right") = MelriZaCommonModule.ItemControllers(intCounter).GetRight()
+                                    dr("Bottom") = MelriZaCommonModule.ItemControllers(intCounter).GetBottom()
                                 End With
                             Catch ex As Exception
                                 CommonModuleAC.SuperDebugPrint("catch")
@@ -491,7 +491,7 @@ Module WorkspaceModule
                                     Dim dr As DataRow
                                     .Rows.Add()
                                     dr = .Rows(.Rows.Count - 1)
-                                    Dim sTempPath As String = SharedState.ItemControllers(intCounter).GetFormPath()
+                                    Dim sTempPath As String = MelriZaCommonModule.ItemControllers(intCounter).GetFormPath()
                                     Dim sTempName As String = ""
                                     Dim pathSplit() As String
                                     pathSplit = Split(sTempPath, "\")
@@ -501,18 +501,18 @@ Module WorkspaceModule
                                         sTempName = sTempPath
                                     End If
                                     Dim sTempFileName As String = sTempName & ".WIN"
-                                    Dim RelativePath As Integer = Len(SharedState.FormStates(intCounter).Databasepath) - Len("\" & sTempFileName) - Len(sFileUSR)
+                                    Dim RelativePath As Integer = Len(MelriZaCommonModule.FormStates(intCounter).Databasepath) - Len("\" & sTempFileName) - Len(sFileUSR)
                                     If RelativePath > 0 Then
-                                        dr("DisplayRelativePath") = Mid$(SharedState.FormStates(intCounter).Databasepath, Len(sFileUSR) + 1, RelativePath)
+                                        dr("DisplayRelativePath") = Mid$(MelriZaCommonModule.FormStates(intCounter).Databasepath, Len(sFileUSR) + 1, RelativePath)
                                     Else
                                         dr("DisplayRelativePath") = ""
                                     End If
                                     dr("DisplayName") = sTempName
-                                    dr("WindowState") = ProcessAndWindowModule.WindowStateInNumero(SharedState.ItemControllers(intCounter).GetWindowState())
-                                    dr("Left") = SharedState.ItemControllers(intCounter).GetLeft()
-                                    dr("Top") = SharedState.ItemControllers(intCounter).GetTop()
-                                    dr("Right") = SharedState.ItemControllers(intCounter).GetRight()
-                                    dr("Bottom") = SharedState.ItemControllers(intCounter).GetBottom()
+                                    dr("WindowState") = ProcessAndWindowModule.WindowStateInNumero(MelriZaCommonModule.ItemControllers(intCounter).GetWindowState())
+                                    dr("Left") = MelriZaCommonModule.ItemControllers(intCounter).GetLeft()
+                                    dr("Top") = MelriZaCommonModule.ItemControllers(intCounter).GetTop()
+                                    dr("Right") = MelriZaCommonModule.ItemControllers(intCounter).GetRight()
+                                    dr("Bottom") = MelriZaCommonModule.ItemControllers(intCounter).GetBottom()
                                 End With
                             Catch ex As Exception
                                 CommonModuleAC.SuperDebugPrint("catch")
@@ -526,13 +526,13 @@ Module WorkspaceModule
                                 Dim dr As DataRow
                                 .Rows.Add()
                                 dr = .Rows(.Rows.Count - 1)
-                                dr("PageIndex") = CalibrationTools.FindTabIndexByName(SharedState.ItemControllers(intCounter).PageName)
-                                If SharedState.LastErrorCode = 1 Then
+                                dr("PageIndex") = CalibrationTools.FindTabIndexByName(MelriZaCommonModule.ItemControllers(intCounter).PageName)
+                                If MelriZaCommonModule.LastErrorCode = 1 Then
                                     Dim xUserControlTabContainer As UserControlTabContainer
-                                    xUserControlTabContainer = CalibrationTools.FindPageByKey(SharedState.ItemControllers(intCounter).PageName)
+                                    xUserControlTabContainer = CalibrationTools.FindPageByKey(MelriZaCommonModule.ItemControllers(intCounter).PageName)
                                     dr("barIndex") = xUserControlTabContainer.GetBarIndexFromWindowIndex(intCounter)
                                 End If
-                                Dim sTempPath As String = SharedState.ItemControllers(intCounter).GetFormPath()
+                                Dim sTempPath As String = MelriZaCommonModule.ItemControllers(intCounter).GetFormPath()
                                 Dim sTempName As String = ""
                                 Dim pathSplit() As String
                                 pathSplit = Split(sTempPath, "\")
@@ -542,18 +542,18 @@ Module WorkspaceModule
                                     sTempName = sTempPath
                                 End If
                                 Dim sTempFileName As String = sTempName & ".CDB"
-                                Dim RelativePath As Integer = Len(SharedState.FormStates(intCounter).Databasepath) - Len("\" & sTempFileName) - Len(sFileUSR)
+                                Dim RelativePath As Integer = Len(MelriZaCommonModule.FormStates(intCounter).Databasepath) - Len("\" & sTempFileName) - Len(sFileUSR)
                                 If RelativePath > 0 Then
-                                    dr("DisplayCalibrationRelativePath") = Mid$(SharedState.FormStates(intCounter).Databasepath, Len(sFileUSR) + 1, RelativePath)
+                                    dr("DisplayCalibrationRelativePath") = Mid$(MelriZaCommonModule.FormStates(intCounter).Databasepath, Len(sFileUSR) + 1, RelativePath)
                                 Else
                                     dr("DisplayCalibrationRelativePath") = ""
                                 End If
                                 dr("DisplayCalibrationName") = sTempName
-                                dr("WindowState") = ProcessAndWindowModule.WindowStateInNumero(SharedState.ItemControllers(intCounter).GetWindowState())
-                                dr("Left") = SharedState.ItemControllers(intCounter).GetLeft()
-                                dr("Top") = SharedState.ItemControllers(intCounter).GetTop()
-                                dr("Right") = SharedState.ItemControllers(intCounter).GetRight()
-                                dr("Bottom") = SharedState.ItemControllers(intCounter).GetBottom()
+                                dr("WindowState") = ProcessAndWindowModule.WindowStateInNumero(MelriZaCommonModule.ItemControllers(intCounter).GetWindowState())
+                                dr("Left") = MelriZaCommonModule.ItemControllers(intCounter).GetLeft()
+                                dr("Top") = MelriZaCommonModule.ItemControllers(intCounter).GetTop()
+                                dr("Right") = MelriZaCommonModule.ItemControllers(intCounter).GetRight()
+                                dr("Bottom") = MelriZaCommonModule.ItemControllers(intCounter).GetBottom()
                             End With
                         Catch ex As Exception
                             CommonModuleAC.SuperDebugPrint("catch")
@@ -602,7 +602,7 @@ Module WorkspaceModule
         End If
 
         Dim xFrmMDI As frmMDI = frmMDI
-        Dim xUserControlTabContainer As UserControlTabContainer = SharedState.FixedPageContainer
+        Dim xUserControlTabContainer As UserControlTabContainer = MelriZaCommonModule.FixedPageContainer
         'apro il workspace
         '-------------------------
 
@@ -696,21 +696,21 @@ Module WorkspaceModule
                                     Dim tempDisplayBaseIndex As Integer = CalibrationTools.OpenDeviceWindow(sTempDisplayPath, IsImport, sDisplayContentType, "", BarIndex, True)
                                     PollingModule.IsScanSuspended = False
                                     If tempDisplayBaseIndex >= 0 Then
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetWindowState(ProcessAndWindowModule.NumeroInWindowState(CShort(dr("WindowState"))))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetWindowState(ProcessAndWindowModule.NumeroInWindowState(CShort(dr("WindowState"))))
 
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetLeft(CInt(dr("Left")))
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetTop(CInt(dr("Top")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetLeft(CInt(dr("Left")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetTop(CInt(dr("Top")))
                                         ' Width and height are rebuilt from the stored edges. For
                                         ' example, Left 100 and Right 740 give a width of 640.
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetWidth(CInt(dr("Right")) - CInt(dr("Left")))
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetHeight(CInt(dr("Bottom")) - CInt(dr("Top")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetWidth(CInt(dr("Right")) - CInt(dr("Left")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetHeight(CInt(dr("Bottom")) - CInt(dr("Top")))
 
                                         ' Windows restored into the fixed area belong to no page.
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).PageName = ""
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).PageName = ""
 
                                         ' The modified flag is reset, so the page is not offered
                                         ' for saving when it is next repositioned.
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetModified(False) 'lo stato di modificato va resettato in modo che al
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetModified(False) 'lo stato di modificato va resettato in modo che al
                                         'successivo posizionamento non venga proposto il salvataggio di una pagina modificata
                                     End If
                                 Else
@@ -718,7 +718,7 @@ Module WorkspaceModule
                                     Dim ErrorMessages() As String = {sTempDisplayPath}
                                     ' A missing window file is reported with its resolved path,
                                     ' and loading continues with the next row.
-                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.DialogOwner, AppContext.AppContext.DialogLanguage, AppContext.AppContext.DialogTitle, SharedState.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
+                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.DialogOwner, AppContext.AppContext.DialogLanguage, AppContext.AppContext.DialogTitle, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
 
                                 End If
 
@@ -760,22 +760,22 @@ Module WorkspaceModule
                                     Dim tempDisplayBaseIndex As Integer = CalibrationTools.OpenDatabaseWindow(sTempDisplayPath, IsImport, sDisplayContentType, "", BarIndex, True)
                                     PollingModule.IsScanSuspended = False
                                     If tempDisplayBaseIndex >= 0 Then
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetWindowState(ProcessAndWindowModule.NumeroInWindowState(CShort(dr("WindowState"))))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetWindowState(ProcessAndWindowModule.NumeroInWindowState(CShort(dr("WindowState"))))
 
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetLeft(CInt(dr("Left")))
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetTop(CInt(dr("Top")))
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetWidth(CInt(dr("Right")) - CInt(dr("Left")))
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetHeight(CInt(dr("Bottom")) - CInt(dr("Top")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetLeft(CInt(dr("Left")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetTop(CInt(dr("Top")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetWidth(CInt(dr("Right")) - CInt(dr("Left")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetHeight(CInt(dr("Bottom")) - CInt(dr("Top")))
 
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).PageName = ""
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).PageName = ""
 
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetModified(False) 'lo stato di modificato va resettato in modo che al
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetModified(False) 'lo stato di modificato va resettato in modo che al
                                         'successivo posizionamento non venga proposto il salvataggio di una pagina modificata
                                     End If
                                 Else
 
                                     Dim ErrorMessages() As String = {sTempDisplayPath}
-                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.DialogOwner, AppContext.AppContext.DialogLanguage, AppContext.AppContext.DialogTitle, SharedState.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
+                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.DialogOwner, AppContext.AppContext.DialogLanguage, AppContext.AppContext.DialogTitle, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
 
                                 End If
 
@@ -839,26 +839,26 @@ Module WorkspaceModule
         ActiveWindowProvider.SetFixedScreensExpanded(False)
         ' After loading, every open window is made visible. Windows on the current page are also
         ' activated, and their bar is shown first if it was hidden.
-        Dim MaxSubScreensIndex As Short = UBound(SharedState.FormStates, 1)
+        Dim MaxSubScreensIndex As Short = UBound(MelriZaCommonModule.FormStates, 1)
         For j As Integer = 0 To MaxSubScreensIndex
-            If SharedState.FormStates(j).Loaded Then
-                If SharedState.ItemControllers(j).IsOpen Then
-                    If SharedState.ItemControllers(j).PageName = ActiveWindowProvider.GetCurrentPageName() Then
+            If MelriZaCommonModule.FormStates(j).Loaded Then
+                If MelriZaCommonModule.ItemControllers(j).IsOpen Then
+                    If MelriZaCommonModule.ItemControllers(j).PageName = ActiveWindowProvider.GetCurrentPageName() Then
                         Dim xBar As DevComponents.DotNetBar.Bar = xUserControlTabContainer.GetBarFromWindowIndex(j)
                         If xBar.Visible = False Then
                             xBar.Visible = True
                             xBar.RecalcLayout()
                             xBar.Refresh()
-                            SharedState.ItemControllers(j).SetVisible(True)
-                            SharedState.ItemControllers(j).SetActive(True)
+                            MelriZaCommonModule.ItemControllers(j).SetVisible(True)
+                            MelriZaCommonModule.ItemControllers(j).SetActive(True)
 
                         Else
-                            SharedState.ItemControllers(j).SetVisible(True)
-                            SharedState.ItemControllers(j).SetActive(True)
+                            MelriZaCommonModule.ItemControllers(j).SetVisible(True)
+                            MelriZaCommonModule.ItemControllers(j).SetActive(True)
 
                         End If
                     Else
-                        SharedState.ItemControllers(j).SetVisible(True)
+                        MelriZaCommonModule.ItemControllers(j).SetVisible(True)
                     End If
                 End If
             End If
@@ -922,11 +922,11 @@ Module WorkspaceModule
                                     ' before the pages and windows below read it.
                                     bSaved = False
                                     AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDevice, AppContext.AppContext.DeviceKind, ClientUtilityModule.LastDeviceName, "DockedTabs", "Enabled", "1", bSaved, False)
-                                    SharedState.LastErrorCode = 1
+                                    MelriZaCommonModule.LastErrorCode = 1
                                 Else
                                     bSaved = False
                                     AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDevice, AppContext.AppContext.DeviceKind, ClientUtilityModule.LastDeviceName, "DockedTabs", "Enabled", "0", bSaved, False)
-                                    SharedState.LastErrorCode = 0
+                                    MelriZaCommonModule.LastErrorCode = 0
                                 End If
                             End If
                         End With
@@ -968,8 +968,8 @@ Module WorkspaceModule
                                 Dim xSuperTabItem As New DevComponents.DotNetBar.SuperTabItem
                                 xSuperTabItem.Name = dr("PageName")
                                 xSuperTabItem.Text = dr("PageName")
-                                xSuperTabItem.TabFont = New System.Drawing.Font(AppContext.AppContext.MainForm.Font.FontFamily, FontModule.GetCustomFontSize(SharedState.ZoomFactor))
-                                xSuperTabItem.SelectedTabFont = New System.Drawing.Font(AppContext.AppContext.MainForm.Font.FontFamily, FontModule.GetCustomFontSize(SharedState.ZoomFactor))
+                                xSuperTabItem.TabFont = New System.Drawing.Font(AppContext.AppContext.MainForm.Font.FontFamily, FontModule.GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
+                                xSuperTabItem.SelectedTabFont = New System.Drawing.Font(AppContext.AppContext.MainForm.Font.FontFamily, FontModule.GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
                                 xSuperTabItem.PredefinedColor = DevComponents.DotNetBar.eTabItemColor.Blue
                                 xSuperTabItem.Visible = True
                                 AddHandler xSuperTabItem.DoubleClick, AddressOf MainWindowModule.OnTabDoubleClick
@@ -1037,7 +1037,7 @@ Module WorkspaceModule
                                 End If
                                 Dim BarIndex As String = ""
                                 'Testo l'esistenza del campo barind
-                                If SharedState.LastErrorCode = 1 Then
+                                If MelriZaCommonModule.LastErrorCode = 1 Then
                                     If .Columns.Contains("BarIndex") Then
                                         Try
                                             BarIndex = "Bar" & (CInt(dr("BarIndex")) + 1).ToString
@@ -1073,25 +1073,25 @@ Module WorkspaceModule
                                     Dim tempDisplayBaseIndex As Integer = CalibrationTools.OpenDeviceWindow(sTempDisplayPath, InThisPage, sDisplayContentType, MainWindowModule.MainTabStrip.Tabs(PageIndex).Name, BarIndex, True)
                                     PollingModule.IsScanSuspended = False
                                     If tempDisplayBaseIndex >= 0 Then
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetWindowState(ProcessAndWindowModule.NumeroInWindowState(CShort(dr("WindowState"))))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetWindowState(ProcessAndWindowModule.NumeroInWindowState(CShort(dr("WindowState"))))
 
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetLeft(CInt(dr("Left")))
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetTop(CInt(dr("Top")))
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetWidth(CInt(dr("Right")) - CInt(dr("Left")))
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetHeight(CInt(dr("Bottom")) - CInt(dr("Top")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetLeft(CInt(dr("Left")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetTop(CInt(dr("Top")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetWidth(CInt(dr("Right")) - CInt(dr("Left")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetHeight(CInt(dr("Bottom")) - CInt(dr("Top")))
 
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).PageName = MainWindowModule.MainTabStrip.Tabs(PageIndex).Name
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).PageName = MainWindowModule.MainTabStrip.Tabs(PageIndex).Name
 
                                         ' Imported windows keep the modified state of their data,
                                         ' while windows restored into the fixed area are always
                                         ' reset to unmodified.
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetModified(SharedState.FormStates(tempDisplayBaseIndex).StatoDatiModificati)
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetModified(MelriZaCommonModule.FormStates(tempDisplayBaseIndex).StatoDatiModificati)
                                     End If
 
                                 Else
 
                                     Dim ErrorMessages() As String = {sTempDisplayPath}
-                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.DialogOwner, AppContext.AppContext.DialogLanguage, AppContext.AppContext.DialogTitle, SharedState.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
+                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.DialogOwner, AppContext.AppContext.DialogLanguage, AppContext.AppContext.DialogTitle, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
 
                                 End If
 
@@ -1108,8 +1108,8 @@ Module WorkspaceModule
                             Dim xSuperTabItem As New DevComponents.DotNetBar.SuperTabItem
                             xSuperTabItem.Name = MainWindowModule.GetHiddenTabName()
                             xSuperTabItem.Text = MainWindowModule.GetHiddenTabName()
-                            xSuperTabItem.TabFont = New System.Drawing.Font(AppContext.AppContext.MainForm.Font.FontFamily, FontModule.GetCustomFontSize(SharedState.ZoomFactor))
-                            xSuperTabItem.SelectedTabFont = New System.Drawing.Font(AppContext.AppContext.MainForm.Font.FontFamily, FontModule.GetCustomFontSize(SharedState.ZoomFactor))
+                            xSuperTabItem.TabFont = New System.Drawing.Font(AppContext.AppContext.MainForm.Font.FontFamily, FontModule.GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
+                            xSuperTabItem.SelectedTabFont = New System.Drawing.Font(AppContext.AppContext.MainForm.Font.FontFamily, FontModule.GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
                             xSuperTabItem.PredefinedColor = DevComponents.DotNetBar.eTabItemColor.Blue
                             xSuperTabItem.Visible = False
                             AddHandler xSuperTabItem.DoubleClick, AddressOf MainWindowModule.OnTabDoubleClick
@@ -1144,22 +1144,22 @@ Module WorkspaceModule
                                     Dim tempDisplayBaseIndex As Integer = CalibrationTools.OpenDeviceWindow(sTempDisplayPath, InThisPage, sDisplayContentType, MainWindowModule.GetHiddenTabName(), BarIndex, True)
                                     PollingModule.IsScanSuspended = False
                                     If tempDisplayBaseIndex >= 0 Then
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetWindowState(ProcessAndWindowModule.NumeroInWindowState(CShort(dr("WindowState"))))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetWindowState(ProcessAndWindowModule.NumeroInWindowState(CShort(dr("WindowState"))))
 
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetLeft(CInt(dr("Left")))
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetTop(CInt(dr("Top")))
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetWidth(CInt(dr("Right")) - CInt(dr("Left")))
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetHeight(CInt(dr("Bottom")) - CInt(dr("Top")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetLeft(CInt(dr("Left")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetTop(CInt(dr("Top")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetWidth(CInt(dr("Right")) - CInt(dr("Left")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetHeight(CInt(dr("Bottom")) - CInt(dr("Top")))
 
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).PageName = MainWindowModule.GetHiddenTabName()
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).PageName = MainWindowModule.GetHiddenTabName()
 
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetModified(SharedState.FormStates(tempDisplayBaseIndex).StatoDatiModificati)
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetModified(MelriZaCommonModule.FormStates(tempDisplayBaseIndex).StatoDatiModificati)
                                     End If
 
                                 Else
 
                                     Dim ErrorMessages() As String = {sTempDisplayPath}
-                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.DialogOwner, AppContext.AppContext.DialogLanguage, AppContext.AppContext.DialogTitle, SharedState.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
+                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.DialogOwner, AppContext.AppContext.DialogLanguage, AppContext.AppContext.DialogTitle, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
 
                                 End If
 
@@ -1182,7 +1182,7 @@ Module WorkspaceModule
                                 End If
                                 Dim BarIndex As String = ""
                                 'Testo l'esistenza del campo barind
-                                If SharedState.LastErrorCode = 1 Then
+                                If MelriZaCommonModule.LastErrorCode = 1 Then
                                     If .Columns.Contains("BarIndex") Then
                                         Try
                                             BarIndex = "Bar" & (CInt(dr("BarIndex")) + 1).ToString
@@ -1217,20 +1217,20 @@ Module WorkspaceModule
                                     PollingModule.IsScanSuspended = False
 
                                     If tempDisplayBaseIndex >= 0 Then
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetWindowState(ProcessAndWindowModule.NumeroInWindowState(CShort(dr("WindowState"))))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetWindowState(ProcessAndWindowModule.NumeroInWindowState(CShort(dr("WindowState"))))
 
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetLeft(CInt(dr("Left")))
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetTop(CInt(dr("Top")))
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetWidth(CInt(dr("Right")) - CInt(dr("Left")))
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetHeight(CInt(dr("Bottom")) - CInt(dr("Top")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetLeft(CInt(dr("Left")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetTop(CInt(dr("Top")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetWidth(CInt(dr("Right")) - CInt(dr("Left")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetHeight(CInt(dr("Bottom")) - CInt(dr("Top")))
 
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).PageName = MainWindowModule.MainTabStrip.Tabs(PageIndex).Name
-                                        SharedState.ItemControllers(tempDisplayBaseIndex).SetModified(SharedState.FormStates(tempDisplayBaseIndex).StatoDatiModificati)
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).PageName = MainWindowModule.MainTabStrip.Tabs(PageIndex).Name
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetModified(MelriZaCommonModule.FormStates(tempDisplayBaseIndex).StatoDatiModificati)
                                     End If
                                 Else
 
                                     Dim ErrorMessages() As String = {sTempDisplayPath}
-                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.DialogOwner, AppContext.AppContext.DialogLanguage, AppContext.AppContext.DialogTitle, SharedState.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
+                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.DialogOwner, AppContext.AppContext.DialogLanguage, AppContext.AppContext.DialogTitle, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
 
                                 End If
 
@@ -1249,7 +1249,7 @@ Module WorkspaceModule
                 End Try
                 ' Docked layouts are restored last, after every window has been placed on its bar.
                 ' Temporary file "@L" & i follows the DisplayPages row order.
-                If SharedState.LastErrorCode = 1 Then
+                If MelriZaCommonModule.LastErrorCode = 1 Then
                     If ds.Tables.Contains("DisplayPages") Then
                         If ds.Tables("DisplayPages").Rows.Count > 0 Then
                             With ds.Tables("DisplayPages")
@@ -1291,15 +1291,15 @@ Module WorkspaceModule
         ActiveWindowProvider.SetFixedScreensExpanded(False)
         ' Windows on the current page and on the hidden tab are made visible and active. Their bar
         ' is looked up only in docked mode, on the current page's container.
-        Dim MaxSubScreensIndex As Short = UBound(SharedState.FormStates, 1)
+        Dim MaxSubScreensIndex As Short = UBound(MelriZaCommonModule.FormStates, 1)
         For j As Integer = 0 To MaxSubScreensIndex
-            If SharedState.FormStates(j).Loaded Then
-                If Not SharedState.ItemControllers Is Nothing Then
+            If MelriZaCommonModule.FormStates(j).Loaded Then
+                If Not MelriZaCommonModule.ItemControllers Is Nothing Then
                     ' The controller array can be shorter than FormStates, so indices beyond it
                     ' are skipped.
-                    If SharedState.ItemControllers.Length > j Then
-                        If SharedState.ItemControllers(j).PageName = ActiveWindowProvider.GetCurrentPageName() Or SharedState.ItemControllers(j).PageName = MainWindowModule.GetHiddenTabName() Then
-                            If SharedState.LastErrorCode = 1 Then
+                    If MelriZaCommonModule.ItemControllers.Length > j Then
+                        If MelriZaCommonModule.ItemControllers(j).PageName = ActiveWindowProvider.GetCurrentPageName() Or MelriZaCommonModule.ItemControllers(j).PageName = MainWindowModule.GetHiddenTabName() Then
+                            If MelriZaCommonModule.LastErrorCode = 1 Then
                                 Dim xUserControlTabContainer As UserControlTabContainer
                                 xUserControlTabContainer = CalibrationTools.FindPageByKey(ActiveWindowProvider.GetCurrentPageName())
                                 Dim xBar As DevComponents.DotNetBar.Bar = xUserControlTabContainer.GetBarFromWindowIndex(j)
@@ -1307,14 +1307,14 @@ Module WorkspaceModule
                                     xBar.Visible = True
                                     xBar.RecalcLayout()
                                     xBar.Refresh()
-                                    SharedState.ItemControllers(j).SetVisible(True)
-                                    SharedState.ItemControllers(j).SetActive(True)
+                                    MelriZaCommonModule.ItemControllers(j).SetVisible(True)
+                                    MelriZaCommonModule.ItemControllers(j).SetActive(True)
                                 Else
-                                    SharedState.ItemControllers(j).SetVisible(True)
-                                    SharedState.ItemControllers(j).SetActive(True)
+                                    MelriZaCommonModule.ItemControllers(j).SetVisible(True)
+                                    MelriZaCommonModule.ItemControllers(j).SetActive(True)
                                 End If
                             Else
-                                SharedState.ItemControllers(j).SetVisible(True)
+                                MelriZaCommonModule.ItemControllers(j).SetVisible(True)
                             End If
                         End If
                     End If

@@ -28,7 +28,7 @@ Module EngineOnOffVersioning
 
         If m3SharedClass.MyReadXML_device_MACRO(mForm, RemDevInterf, mVersionType, myKDataSet, mDeviceFullName, mDeviceExists, version, mReadDBF, mReadSingleTable, mDevQuantity, mCurrentDev, LoadStaticMODBUS, ReadCOO, ReadAlsoSharedFolder, False) Then
             Dim myError As Boolean = False
-            Call DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible, myError, True, True, myKDataSet, ReadCOO, CalibrationTools.CalibrationSourceGuid, mVersion)
+            Call DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, myError, True, True, myKDataSet, ReadCOO, CalibrationTools.CalibrationSourceGuid, mVersion)
             ' ReadEngineStatus uses this name to look up the device entry and resolve addresses.
             CalibrationTools.CalibrationSourceName = mVersion
             CalibrationTools.BorderAlpha = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(mVersion).CpVersion
@@ -86,10 +86,10 @@ Module EngineOnOffVersioning
         ' is resolved. It therefore ends up as it was, whatever the resolving call does to it.
         AddressRegister = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CalibrationTools.CalibrationSourceName).StaticTableStartAddress
         ' The resolution also returns the byte count, and that count sets both size fields below.
-        myStat.VarAddressAndSize.VarSource.set_FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible, AppContext.AppContext.Devices(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible, CalibrationTools.CalibrationSourceName, "", "", CalibrationTools.CachedKey, NumeroByte))
+        myStat.VarAddressAndSize.VarSource.set_FullAddressProperty(MelriZaCommonModule.IsGridVisible, AppContext.AppContext.Devices(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(MelriZaCommonModule.IsGridVisible, CalibrationTools.CalibrationSourceName, "", "", CalibrationTools.CachedKey, NumeroByte))
         AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CalibrationTools.CalibrationSourceName).StaticTableStartAddress = AddressRegister
-        myStat.VarAddressAndSize.VarSource.set_VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible, NumeroByte)
-        myStat.VarAddressAndSize.VarSource.set_CustomSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible, NumeroByte)
+        myStat.VarAddressAndSize.VarSource.set_VariableDesignedSize(MelriZaCommonModule.IsGridVisible, NumeroByte)
+        myStat.VarAddressAndSize.VarSource.set_CustomSize(MelriZaCommonModule.IsGridVisible, NumeroByte)
 
         Dim mDbMisName As String = ""
         Dim mBaseForm As String = ""
@@ -97,7 +97,7 @@ Module EngineOnOffVersioning
         Call AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(CalibrationTools.CalibrationSourceGuid, mDbMisName, mBaseForm, mCompleteForm)
         myStat.DbMis_set(mDbMisName, mBaseForm, mCompleteForm)
         ' Stops here when the configured address text could not be turned into a usable address.
-        If myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible).IsOK = False Then
+        If myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(MelriZaCommonModule.IsGridVisible).IsOK = False Then
             ReadEngineStatus = 0
             ReadError = True
             Exit Function
@@ -105,7 +105,7 @@ Module EngineOnOffVersioning
 
         ReadSingleVar = False
         Dim xData(-1) As Byte
-        ErrCom = AppContext.AppContext.Devices(0).ECTCommObj.SCO_ReadDataCAN(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible, CalibrationTools.CalibrationSourceName, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible).ReadOnlyAddressValue(), myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible), LsbMsbType, Valore, xData)
+        ErrCom = AppContext.AppContext.Devices(0).ECTCommObj.SCO_ReadDataCAN(MelriZaCommonModule.IsGridVisible, CalibrationTools.CalibrationSourceName, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(MelriZaCommonModule.IsGridVisible), LsbMsbType, Valore, xData)
         ' And binds tighter than Or, so this fails when the CAN read reports failure or the value
         ' is anything other than 0 or 1. A read that succeeds with, say, 2 still counts as an
         ' error and returns 0.
@@ -178,7 +178,7 @@ Module EngineOnOffVersioning
                     ' name. If this read fails, nothing is written.
                     If m3SharedClass.MyReadXML_device_MACRO(mForm, RemDevInterf, mVersionType, myKDataSet, mDeviceFullName, mDeviceExists, version, mReadDBF, mReadSingleTable, mDevQuantity, mCurrentDev, LoadStaticMODBUS, ReadCOO, ReadAlsoSharedFolder, False) Then
                         Dim myError As Boolean = False
-                        Call DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible, myError, True, True, myKDataSet, ReadCOO, CalibrationTools.CalibrationSourceGuid, mDbMisBasePuro)
+                        Call DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, myError, True, True, myKDataSet, ReadCOO, CalibrationTools.CalibrationSourceGuid, mDbMisBasePuro)
 
                         If myKDataSet.Tables("TabEngineOnOff").Rows.Count > 0 Then
 
@@ -195,9 +195,9 @@ Module EngineOnOffVersioning
                                 myStat.DbMis_set(mDbMisName, mBaseForm, mCompleteForm)
                                 ' The command register is resolved from XA_CommandAddress, not
                                 ' from the status address. Its byte count sizes the writes.
-                                myStat.VarAddressAndSize.VarSource.set_FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible, AppContext.AppContext.Devices(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible, mDbMisBasePuro, "", "", mEngineAddress, NumeroByte))
-                                myStat.VarAddressAndSize.VarSource.set_VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible, NumeroByte)
-                                myStat.VarAddressAndSize.VarSource.set_CustomSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible, NumeroByte)
+                                myStat.VarAddressAndSize.VarSource.set_FullAddressProperty(MelriZaCommonModule.IsGridVisible, AppContext.AppContext.Devices(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(MelriZaCommonModule.IsGridVisible, mDbMisBasePuro, "", "", mEngineAddress, NumeroByte))
+                                myStat.VarAddressAndSize.VarSource.set_VariableDesignedSize(MelriZaCommonModule.IsGridVisible, NumeroByte)
+                                myStat.VarAddressAndSize.VarSource.set_CustomSize(MelriZaCommonModule.IsGridVisible, NumeroByte)
 
                                 ' A status of 1 sends code 19 and a status of 0 sends code 18.
                                 ' Each is followed by the same pause, read-back and clear.
@@ -206,7 +206,7 @@ Module EngineOnOffVersioning
                                     Case 1
 
                                         ScratchPadB = 19
-                                        Call AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible).ReadOnlyAddressValue(), ScratchPadB, myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(mDbMisBasePuro).LSBMSB)
+                                        Call AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), ScratchPadB, myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(mDbMisBasePuro).LSBMSB)
                                         ' The reply is read 100 ms after the write.
                                         CalneZa.TimeModule.msPause(100)
                                         tmrScaduto = False
@@ -214,7 +214,7 @@ Module EngineOnOffVersioning
                                         ' The reply value overwrites Attiva. Select Case evaluated
                                         ' Attiva once on entry, so this does not change the branch
                                         ' taken.
-                                        OnOffState = AppContext.AppContext.Devices(0).ECTCommObj.SCO_ReadDataCAN(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible, mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible).ReadOnlyAddressValue(), myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible), LenNVNrx, Attiva, xData)
+                                        OnOffState = AppContext.AppContext.Devices(0).ECTCommObj.SCO_ReadDataCAN(MelriZaCommonModule.IsGridVisible, mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(MelriZaCommonModule.IsGridVisible), LenNVNrx, Attiva, xData)
 
                                         ' The reply is compared with the command code plus &H80.
                                         ' For code 19 that is 19 + 128 = 147.
@@ -226,15 +226,15 @@ Module EngineOnOffVersioning
                                         ' The register is written back to 0 after every command,
                                         ' whatever the reply byte held.
                                         ScratchPadB = 0
-                                        Call AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible).ReadOnlyAddressValue(), ScratchPadB, myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(mDbMisBasePuro).LSBMSB)
+                                        Call AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), ScratchPadB, myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(mDbMisBasePuro).LSBMSB)
 
                                     Case 0
 
                                         ScratchPadB = 18
-                                        Call AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible).ReadOnlyAddressValue(), ScratchPadB, myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(mDbMisBasePuro).LSBMSB)
+                                        Call AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), ScratchPadB, myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(mDbMisBasePuro).LSBMSB)
                                         CalneZa.TimeModule.msPause(100)
                                         Dim xData(-1) As Byte
-                                        OnOffState = AppContext.AppContext.Devices(0).ECTCommObj.SCO_ReadDataCAN(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible, mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible).ReadOnlyAddressValue(), myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible), LenNVNrx, Attiva, xData)
+                                        OnOffState = AppContext.AppContext.Devices(0).ECTCommObj.SCO_ReadDataCAN(MelriZaCommonModule.IsGridVisible, mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(MelriZaCommonModule.IsGridVisible), LenNVNrx, Attiva, xData)
 
                                         If xData(2) = ScratchPadB + &H80 Then
                                             'OK
@@ -242,7 +242,7 @@ Module EngineOnOffVersioning
                                         End If
 
                                         ScratchPadB = 0
-                                        Call AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible).ReadOnlyAddressValue(), ScratchPadB, myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(mDbMisBasePuro).LSBMSB)
+                                        Call AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), ScratchPadB, myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(mDbMisBasePuro).LSBMSB)
 
                                 End Select
 
@@ -258,7 +258,7 @@ Module EngineOnOffVersioning
                 Else
 
                     ' mDbMisBasePuro is still empty on this path.
-                    AppContext.AppContext.Devices(0).ECTCommObj.MessaggioProblemaComunicazione(mDbMisBasePuro, AppContext.AppContext.ErrorsToDisplay, W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.ThresholdLevel, CalneZa.EvneZa.VoceDiDatabaseMenu(AppContext.AppContext.ErrorsToDisplay, "CommunicationErrorMessages", "DETAILED_ERROR_EngineOnOff", W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.OperatorName, Nothing), False)
+                    AppContext.AppContext.Devices(0).ECTCommObj.MessaggioProblemaComunicazione(mDbMisBasePuro, AppContext.AppContext.ErrorsToDisplay, MelriZaCommonModule.ThresholdLevel, CalneZa.EvneZa.VoceDiDatabaseMenu(AppContext.AppContext.ErrorsToDisplay, "CommunicationErrorMessages", "DETAILED_ERROR_EngineOnOff", MelriZaCommonModule.OperatorName, Nothing), False)
 
                 End If
 

@@ -74,7 +74,7 @@ Module MainWindowModule
 
             Call UpdateStackedIndicators()
 
-            If AppState.IsGridVisible = True Then
+            If MelriZaCommonModule.IsGridVisible = True Then
 
                 If MainWindowModule.UpdateIntervalMs <> PollingModule.GetFastPollPeriod() Then
                     MainWindowModule.UpdateIntervalMs = PollingModule.GetFastPollPeriod()
@@ -141,17 +141,17 @@ Module MainWindowModule
         _isRefreshing = True
         ' Each request flag in this method is cleared before its action runs, so the action runs
         ' once even if it raises the same flag again.
-        If AppState.SaveRequested = True Then
-            AppState.SaveRequested = False
+        If MelriZaCommonModule.SaveRequested = True Then
+            MelriZaCommonModule.SaveRequested = False
             Call CalibrationTools.RefreshUpdatableState()
         End If
-        If AppState.IsRunning = True Then
-            AppState.IsRunning = False
+        If MelriZaCommonModule.IsRunning = True Then
+            MelriZaCommonModule.IsRunning = False
             Call CalibrationTools.UpdateCommandVisibility()
         End If
-        If AppState.IsCalibrationOpen = True Then
-            AppState.IsCalibrationOpen = False
-            Call CalibrationNotifier.SyncCalibrationTickAndIndex(AppState.CalibrationData)
+        If MelriZaCommonModule.IsCalibrationOpen = True Then
+            MelriZaCommonModule.IsCalibrationOpen = False
+            Call CalibrationNotifier.SyncCalibrationTickAndIndex(MelriZaCommonModule.CalibrationData)
             Call CalibrationTools.NotifyLoadedDevices()
         End If
         If KnobController.RetryPending Then
@@ -168,25 +168,25 @@ Module MainWindowModule
         If ActiveWindowProvider.WindowToClose >= 0 Then
             windowToClose = ActiveWindowProvider.WindowToClose
             ActiveWindowProvider.WindowToClose = -1
-            AppState.ItemControllers(windowToClose).CloseWindow()
+            MelriZaCommonModule.ItemControllers(windowToClose).CloseWindow()
             My.Application.DoEvents()
         End If
         ' Each window that has any controls must carry an "info" StatusStrip holding both
         ' "stackedcontrolsimage" and "outsidecontrolsimage". Visibility is written only when it
         ' differs, so unchanged windows are not repainted every cycle.
-        Dim maxindarray As Integer = UBound(AppState.FormStates)
+        Dim maxindarray As Integer = UBound(MelriZaCommonModule.FormStates)
         For indiceForm = 0 To maxindarray
-            If AppState.FormStates(indiceForm).Loaded Then
-                If AppState.ItemControllers(indiceForm).WinEditorForm.Controls.Count > 0 Then
-                    If CType(CType(AppState.ItemControllers(indiceForm).WinEditorForm.Controls.Item("info"), StatusStrip).Items("stackedcontrolsimage"), System.Windows.Forms.ToolStripItem).Visible <> AppState.FormStates(indiceForm).SomeControlsAreStacked Then
-                        CType(CType(AppState.ItemControllers(indiceForm).WinEditorForm.Controls.Item("info"), StatusStrip).Items("stackedcontrolsimage"), System.Windows.Forms.ToolStripItem).Visible = AppState.FormStates(indiceForm).SomeControlsAreStacked
-                        CType(AppState.ItemControllers(indiceForm).WinEditorForm.Controls.Item("info"), StatusStrip).Refresh()
-                        AppState.ItemControllers(indiceForm).WinEditorForm.Refresh()
+            If MelriZaCommonModule.FormStates(indiceForm).Loaded Then
+                If MelriZaCommonModule.ItemControllers(indiceForm).WinEditorForm.Controls.Count > 0 Then
+                    If CType(CType(MelriZaCommonModule.ItemControllers(indiceForm).WinEditorForm.Controls.Item("info"), StatusStrip).Items("stackedcontrolsimage"), System.Windows.Forms.ToolStripItem).Visible <> MelriZaCommonModule.FormStates(indiceForm).SomeControlsAreStacked Then
+                        CType(CType(MelriZaCommonModule.ItemControllers(indiceForm).WinEditorForm.Controls.Item("info"), StatusStrip).Items("stackedcontrolsimage"), System.Windows.Forms.ToolStripItem).Visible = MelriZaCommonModule.FormStates(indiceForm).SomeControlsAreStacked
+                        CType(MelriZaCommonModule.ItemControllers(indiceForm).WinEditorForm.Controls.Item("info"), StatusStrip).Refresh()
+                        MelriZaCommonModule.ItemControllers(indiceForm).WinEditorForm.Refresh()
                     End If
-                    If CType(CType(AppState.ItemControllers(indiceForm).WinEditorForm.Controls.Item("info"), StatusStrip).Items("outsidecontrolsimage"), System.Windows.Forms.ToolStripItem).Visible <> AppState.FormStates(indiceForm).SomeControlsAreOutside Then
-                        CType(CType(AppState.ItemControllers(indiceForm).WinEditorForm.Controls.Item("info"), StatusStrip).Items("outsidecontrolsimage"), System.Windows.Forms.ToolStripItem).Visible = AppState.FormStates(indiceForm).SomeControlsAreOutside
-                        CType(AppState.ItemControllers(indiceForm).WinEditorForm.Controls.Item("info"), StatusStrip).Refresh()
-                        AppState.ItemControllers(indiceForm).WinEditorForm.Refresh()
+                    If CType(CType(MelriZaCommonModule.ItemControllers(indiceForm).WinEditorForm.Controls.Item("info"), StatusStrip).Items("outsidecontrolsimage"), System.Windows.Forms.ToolStripItem).Visible <> MelriZaCommonModule.FormStates(indiceForm).SomeControlsAreOutside Then
+                        CType(CType(MelriZaCommonModule.ItemControllers(indiceForm).WinEditorForm.Controls.Item("info"), StatusStrip).Items("outsidecontrolsimage"), System.Windows.Forms.ToolStripItem).Visible = MelriZaCommonModule.FormStates(indiceForm).SomeControlsAreOutside
+                        CType(MelriZaCommonModule.ItemControllers(indiceForm).WinEditorForm.Controls.Item("info"), StatusStrip).Refresh()
+                        MelriZaCommonModule.ItemControllers(indiceForm).WinEditorForm.Refresh()
                     End If
                 End If
             End If
@@ -198,23 +198,23 @@ Module MainWindowModule
             ActiveWindowProvider.PasswordClearRequest.IsPending = False
             If ActiveWindowProvider.PasswordClearRequest.Category = 1 Then
                 ClientUtilityModule.ShowToast(ActiveWindowProvider.PasswordClearRequest.Message)
-                Dim maxForm As Integer = UBound(AppState.FormStates)
+                Dim maxForm As Integer = UBound(MelriZaCommonModule.FormStates)
                 For formIndex As Integer = 0 To maxForm
-                    If AppState.FormStates(formIndex).Loaded Then
-                        Select Case AppState.FormStates(formIndex).Sottomodalita_comunicazione
+                    If MelriZaCommonModule.FormStates(formIndex).Loaded Then
+                        Select Case MelriZaCommonModule.FormStates(formIndex).Sottomodalita_comunicazione
                             Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_NORMALE, _
                                 DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_TEST
                                 ' Normal and test mode windows act only when Index is 1. Only type
                                 ' 6 updatable controls whose CalibrationType equals the request
                                 ' category are affected, which means 1 here.
                                 If ActiveWindowProvider.PasswordClearRequest.Index = 1 Then
-                                    For Each ctrl As CtrlWinClass In AppState.ControlCache(formIndex).Values
+                                    For Each ctrl As CtrlWinClass In MelriZaCommonModule.ControlCache(formIndex).Values
                                         If ctrl.CtrlAggiornabile Then
                                             Select Case ctrl.tipo
                                                 Case 6
                                                     If ctrl.CalibrazionePassaggio.CalibrationType = ActiveWindowProvider.PasswordClearRequest.Category Then
                                                         AppContext.AppContext.GridFilterService.SetCommonPassword(ctrl.DbMisBasePuro_get(), 1, "")
-                                                        Dim pot As Controllo_tipo_potenziometro = AppState.ItemControllers(ctrl.windowindex).FindPotentiometer(ctrl.MyKeyInCollection, isPotFound)
+                                                        Dim pot As Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(ctrl.windowindex).FindPotentiometer(ctrl.MyKeyInCollection, isPotFound)
                                                         If isPotFound Then
                                                             pot.MySideGrid.Visible = False
                                                             ' Hides the potentiometer side grid and collapses
@@ -229,15 +229,15 @@ Module MainWindowModule
                             Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE
                                 ' Calibration mode windows must match both the calibration index
                                 ' and the descriptor category of the request.
-                                If AppState.FormStates(formIndex).Base.Calibration1BasedIndex = ActiveWindowProvider.PasswordClearRequest.Index And _
-                                    AppState.FormStates(formIndex).Base.DescriptorCategory = ActiveWindowProvider.PasswordClearRequest.Category Then
-                                    AppContext.AppContext.GridFilterService.SetCommonPassword(AppState.FormStates(formIndex).Base.DeviceShortName_base, AppState.FormStates(formIndex).Base.Calibration1BasedIndex, "")
-                                    AppState.FormStates(formIndex).Base.DeviceParametersOk = False
-                                    AppState.FormStates(formIndex).Base.Parola_Ok = False
-                                    For Each arrCtrl As CtrlWinClass In AppState.ControlCache(formIndex).Values
+                                If MelriZaCommonModule.FormStates(formIndex).Base.Calibration1BasedIndex = ActiveWindowProvider.PasswordClearRequest.Index And _
+                                    MelriZaCommonModule.FormStates(formIndex).Base.DescriptorCategory = ActiveWindowProvider.PasswordClearRequest.Category Then
+                                    AppContext.AppContext.GridFilterService.SetCommonPassword(MelriZaCommonModule.FormStates(formIndex).Base.DeviceShortName_base, MelriZaCommonModule.FormStates(formIndex).Base.Calibration1BasedIndex, "")
+                                    MelriZaCommonModule.FormStates(formIndex).Base.DeviceParametersOk = False
+                                    MelriZaCommonModule.FormStates(formIndex).Base.Parola_Ok = False
+                                    For Each arrCtrl As CtrlWinClass In MelriZaCommonModule.ControlCache(formIndex).Values
                                         Select Case arrCtrl.tipo
                                             Case 104, 105
-                                                Dim calArray As Controllo_tipo_CalibrationArray = AppState.ItemControllers(arrCtrl.windowindex).FindCalibrationArray(arrCtrl.MyKeyInCollection, isArrayFound)
+                                                Dim calArray As Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(arrCtrl.windowindex).FindCalibrationArray(arrCtrl.MyKeyInCollection, isArrayFound)
                                                 calArray.Stability = ECTConst.ArrayStabilitylevels.None
                                                 calArray.SetToolStripVettore(False)
                                                 calArray.SplitGridE2D.Visible = False
@@ -261,14 +261,14 @@ Module MainWindowModule
             ActiveWindowProvider.CalibrationReloadRequest.IsPending = False
             If ActiveWindowProvider.CalibrationReloadRequest.Category = 1 Then
                 ClientUtilityModule.ShowToast(ActiveWindowProvider.CalibrationReloadRequest.Message)
-                Dim maxForm As Integer = UBound(AppState.FormStates)
+                Dim maxForm As Integer = UBound(MelriZaCommonModule.FormStates)
                 For formIndex As Integer = 0 To maxForm
-                    If AppState.FormStates(formIndex).Loaded Then
-                        Select Case AppState.FormStates(formIndex).Sottomodalita_comunicazione
+                    If MelriZaCommonModule.FormStates(formIndex).Loaded Then
+                        Select Case MelriZaCommonModule.FormStates(formIndex).Sottomodalita_comunicazione
                             Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_NORMALE, _
                                 DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_TEST
                                 If ActiveWindowProvider.CalibrationReloadRequest.Index = 1 Then
-                                    For Each ctrl As CtrlWinClass In AppState.ControlCache(formIndex).Values
+                                    For Each ctrl As CtrlWinClass In MelriZaCommonModule.ControlCache(formIndex).Values
                                         If ctrl.CtrlAggiornabile Then
                                             Select Case ctrl.tipo
                                                 Case 6
@@ -280,15 +280,15 @@ Module MainWindowModule
                                     Next
                                 End If
                             Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE
-                                If AppState.FormStates(formIndex).Base.Calibration1BasedIndex = ActiveWindowProvider.CalibrationReloadRequest.Index And _
-                                    AppState.FormStates(formIndex).Base.DescriptorCategory = ActiveWindowProvider.CalibrationReloadRequest.Category Then
-                                    AppState.FormStates(formIndex).Base.DeviceParametersOk = False
-                                    AppState.FormStates(formIndex).Base.Parola_Ok = False
+                                If MelriZaCommonModule.FormStates(formIndex).Base.Calibration1BasedIndex = ActiveWindowProvider.CalibrationReloadRequest.Index And _
+                                    MelriZaCommonModule.FormStates(formIndex).Base.DescriptorCategory = ActiveWindowProvider.CalibrationReloadRequest.Category Then
+                                    MelriZaCommonModule.FormStates(formIndex).Base.DeviceParametersOk = False
+                                    MelriZaCommonModule.FormStates(formIndex).Base.Parola_Ok = False
                                     PollingModule.LoadDeviceParameters(formIndex, AppContext.AppContext.GetDeviceParameterFile(formIndex))
-                                    For Each arrCtrl As CtrlWinClass In AppState.ControlCache(formIndex).Values
+                                    For Each arrCtrl As CtrlWinClass In MelriZaCommonModule.ControlCache(formIndex).Values
                                         Select Case arrCtrl.tipo
                                             Case 104, 105
-                                                Dim calArray As Controllo_tipo_CalibrationArray = AppState.ItemControllers(arrCtrl.windowindex).FindCalibrationArray(arrCtrl.MyKeyInCollection, isResetArrayFound)
+                                                Dim calArray As Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(arrCtrl.windowindex).FindCalibrationArray(arrCtrl.MyKeyInCollection, isResetArrayFound)
                                                 calArray.Stability = ECTConst.ArrayStabilitylevels.None
                                                 calArray.SetToolStripVettore(False)
                                                 calArray.SplitGridE2D.Visible = False
@@ -306,89 +306,89 @@ Module MainWindowModule
         ' Stage 2 of the ProgressValue sequence moves to 3 here, and DisposeResources moves 3 to
         ' 4. Returning early skips every other request for this cycle; those requests stay set and
         ' run on the next one.
-        If AppState.ProgressValue = 2 Then
+        If MelriZaCommonModule.ProgressValue = 2 Then
             CalibrationNotifier.NotifyMainMenu(1)
-            AppState.ProgressValue = 3
+            MelriZaCommonModule.ProgressValue = 3
             _isRefreshing = False
             Exit Sub
         End If
 
         ' Both flags lead to the same rebuild. When both are set, the export workspace is built
         ' and the containers are arranged twice in one cycle.
-        If AppState.IsUpdating = True Then
-            AppState.IsUpdating = False
+        If MelriZaCommonModule.IsUpdating = True Then
+            MelriZaCommonModule.IsUpdating = False
             WorkspaceModule.BuildExportWorkspace()
             Call ArrangeTabContainers()
         End If
-        If AppState.IsRefreshing = True Then
-            AppState.IsRefreshing = False
+        If MelriZaCommonModule.IsRefreshing = True Then
+            MelriZaCommonModule.IsRefreshing = False
             WorkspaceModule.BuildExportWorkspace()
             Call ArrangeTabContainers()
         End If
-        If AppState.IsSaved = True Then
-            AppState.IsSaved = False
+        If MelriZaCommonModule.IsSaved = True Then
+            MelriZaCommonModule.IsSaved = False
             ' MaximizePending is examined only when IsSaved is also set; otherwise it stays
             ' pending.
-            If AppState.MaximizePending = True Then
-                AppState.MaximizePending = False
+            If MelriZaCommonModule.MaximizePending = True Then
+                MelriZaCommonModule.MaximizePending = False
                 Dim currentScreen As System.Windows.Forms.Screen = System.Windows.Forms.Screen.FromControl(AppContext.AppContext.MainForm)
-                maximizeFormWithCeiling(currentScreen, AppContext.AppContext.MainForm, AppState.SelectedRow)
+                maximizeFormWithCeiling(currentScreen, AppContext.AppContext.MainForm, MelriZaCommonModule.SelectedRow)
             End If
         End If
 
-        If AppState.IsChanged = True Then
-            AppState.IsChanged = False
-            TryTopAlignment(AppContext.AppContext.MainForm, AppState.SelectedColumn)
+        If MelriZaCommonModule.IsChanged = True Then
+            MelriZaCommonModule.IsChanged = False
+            TryTopAlignment(AppContext.AppContext.MainForm, MelriZaCommonModule.SelectedColumn)
             WorkspaceModule.BuildExportWorkspace()
         End If
-        If AppState.HasFocus = True Then
-            AppState.HasFocus = False
-            TryLeftAlignment(AppContext.AppContext.MainForm, AppState.FocusedIndex)
+        If MelriZaCommonModule.HasFocus = True Then
+            MelriZaCommonModule.HasFocus = False
+            TryLeftAlignment(AppContext.AppContext.MainForm, MelriZaCommonModule.FocusedIndex)
             WorkspaceModule.BuildExportWorkspace()
         End If
-        If AppState.IsCollapsed = True Then
-            AppState.IsCollapsed = False
-            TryHeightAlignment(AppContext.AppContext.MainForm, AppState.ZoomLevel)
+        If MelriZaCommonModule.IsCollapsed = True Then
+            MelriZaCommonModule.IsCollapsed = False
+            TryHeightAlignment(AppContext.AppContext.MainForm, MelriZaCommonModule.ZoomLevel)
             WorkspaceModule.BuildExportWorkspace()
         End If
-        If AppState.IsHighlighted = True Then
-            AppState.IsHighlighted = False
-            TryWidthAlignment(AppContext.AppContext.MainForm, AppState.HistoryIndex)
+        If MelriZaCommonModule.IsHighlighted = True Then
+            MelriZaCommonModule.IsHighlighted = False
+            TryWidthAlignment(AppContext.AppContext.MainForm, MelriZaCommonModule.HistoryIndex)
             WorkspaceModule.BuildExportWorkspace()
         End If
 
         ' Server state requests are handled in a fixed order: suspend, restart, refresh only, then
         ' resume. When several are set in the same cycle, the last read processor call wins.
-        If AppState.IsSelectedAll = True Then
-            AppState.IsSelectedAll = False
+        If MelriZaCommonModule.IsSelectedAll = True Then
+            MelriZaCommonModule.IsSelectedAll = False
 
             AppContext.AppContext.RefreshServerState()
 
             AppContext.AppContext.SuspendReadProcessor()
         End If
-        If AppState.IsLocked2 = True Then
-            AppState.IsLocked2 = False
+        If MelriZaCommonModule.IsLocked2 = True Then
+            MelriZaCommonModule.IsLocked2 = False
             AppContext.AppContext.RefreshServerState()
 
             AppContext.AppContext.RestartReadProcessor()
         End If
 
-        If AppState.IsHidden = True Then
-            AppState.IsHidden = False
+        If MelriZaCommonModule.IsHidden = True Then
+            MelriZaCommonModule.IsHidden = False
 
             AppContext.AppContext.RefreshServerState()
         End If
-        If AppState.IsTimerRunning = True Then
-            AppState.IsTimerRunning = False
+        If MelriZaCommonModule.IsTimerRunning = True Then
+            MelriZaCommonModule.IsTimerRunning = False
             AppContext.AppContext.RefreshServerState()
             AppContext.AppContext.ResumeReadProcessor()
         End If
         ' LeftBound holds the pending connection request: 1 connects, 10 connects with retries
         ' while the main form is disabled, and 2 disconnects. It is set by RequestPotAction and
         ' CheckFreezeRayStatus. It is reset to 0 first so the request runs once.
-        Select Case AppState.LeftBound
+        Select Case MelriZaCommonModule.LeftBound
             Case 1
-                AppState.LeftBound = 0
+                MelriZaCommonModule.LeftBound = 0
                 ' View updates and polling are stopped, and the worker is drained, so that no poll
                 ' or layout cycle overlaps the connection attempt.
                 MainWindowModule.IsUpdating = False
@@ -400,7 +400,7 @@ Module MainWindowModule
                     PollingModule.InitializeDevices()
                     CalibrationTools.NotifyLoadedDevices()
                     If AppContext.AppContext.ServerNodes(0).Connected Then
-                        AppState.IsGridVisible = True
+                        MelriZaCommonModule.IsGridVisible = True
                         EditPermissions.SetReadOnly(False)
                         ' Restarting the beep clock means the first alarm beep in
                         ' CheckFreezeRayStatus comes no sooner than 3 s after a successful
@@ -412,7 +412,7 @@ Module MainWindowModule
                 AppContext.AppContext.PollingEnabled = True
                 MainWindowModule.IsUpdating = True
             Case 10
-                AppState.LeftBound = 0
+                MelriZaCommonModule.LeftBound = 0
 
                 AppContext.AppContext.MainForm.Enabled = False
                 MainWindowModule.IsUpdating = False
@@ -435,7 +435,7 @@ Module MainWindowModule
                     PollingModule.InitializeDevices()
                     CalibrationTools.NotifyLoadedDevices()
                     If AppContext.AppContext.ServerNodes(0).Connected Then
-                        AppState.IsGridVisible = True
+                        MelriZaCommonModule.IsGridVisible = True
                         EditPermissions.SetReadOnly(False)
                         AppContext.AppContext.LastBeepTick = System.Environment.TickCount
                     End If
@@ -445,7 +445,7 @@ Module MainWindowModule
                 MainWindowModule.IsUpdating = True
                 AppContext.AppContext.MainForm.Enabled = True
             Case 2
-                AppState.LeftBound = 0
+                MelriZaCommonModule.LeftBound = 0
                 AppContext.AppContext.PollingEnabled = False
                 PollingModule.WaitForPendingWorker()
                 If AppContext.AppContext.ServerNodes(0).Connected Then
@@ -456,7 +456,7 @@ Module MainWindowModule
                     PollingModule.ForceRefresh = True
                     PollingModule.OnPollTick(True)
                     PollingModule.ForceRefresh = False
-                    AppState.IsGridVisible = False
+                    MelriZaCommonModule.IsGridVisible = False
                     AppContext.AppContext.SetCommunicationState(4)
                     AppContext.AppContext.ClearDeviceData()
                     CalibrationTools.ApplyLogoAndRefresh(True)
@@ -473,33 +473,33 @@ Module MainWindowModule
 
         ' The branches below are exclusive within one cycle. While IsConnected or IsProcessing is
         ' set, the deferred reloads and the poll tick are skipped until a later cycle.
-        If AppState.IsConnected = True Then
-            AppState.IsConnected = False
-            Call AppContext.AppContext.PutTrendToWindow(AppState.DeviceCode)
+        If MelriZaCommonModule.IsConnected = True Then
+            MelriZaCommonModule.IsConnected = False
+            Call AppContext.AppContext.PutTrendToWindow(MelriZaCommonModule.DeviceCode)
         Else
-            If AppState.IsProcessing = True Then
-                AppState.IsProcessing = False
+            If MelriZaCommonModule.IsProcessing = True Then
+                MelriZaCommonModule.IsProcessing = False
                 Try
                     ' In VB, And binds tighter than Or, so this reads (minimized and target not
                     ' minimized) or (not minimized and target minimized). Only moves into or out
                     ' of Minimized are applied. A request to go from Normal to Maximized, or back,
                     ' leaves the window as it is.
-                    If AppContext.AppContext.MainForm.WindowState = FormWindowState.Minimized And ProcessAndWindowModule.NumeroInWindowState(AppState.StatusCode) <> FormWindowState.Minimized Or AppContext.AppContext.MainForm.WindowState <> FormWindowState.Minimized And ProcessAndWindowModule.NumeroInWindowState(AppState.StatusCode) = FormWindowState.Minimized Then
-                        AppContext.AppContext.MainForm.WindowState = ProcessAndWindowModule.NumeroInWindowState(AppState.StatusCode)
+                    If AppContext.AppContext.MainForm.WindowState = FormWindowState.Minimized And ProcessAndWindowModule.NumeroInWindowState(MelriZaCommonModule.StatusCode) <> FormWindowState.Minimized Or AppContext.AppContext.MainForm.WindowState <> FormWindowState.Minimized And ProcessAndWindowModule.NumeroInWindowState(MelriZaCommonModule.StatusCode) = FormWindowState.Minimized Then
+                        AppContext.AppContext.MainForm.WindowState = ProcessAndWindowModule.NumeroInWindowState(MelriZaCommonModule.StatusCode)
                     End If
                 Catch ex As Exception
                     SuperDebugPrint(ex.Message)
                 End Try
 
             Else
-                If AppState.ShowGridLines = True Then
-                    AppState.ShowGridLines = False
+                If MelriZaCommonModule.ShowGridLines = True Then
+                    MelriZaCommonModule.ShowGridLines = False
 
                     AppContext.AppContext.PollingEnabled = False
 
                     PollingModule.WaitForPendingWorker()
 
-                    CalibrationNotifier.RefreshChangedCalibrationControls(AppState.CalibrationData)
+                    CalibrationNotifier.RefreshChangedCalibrationControls(MelriZaCommonModule.CalibrationData)
 
                     CalibrationTools.NotifyLoadedDevices()
 
@@ -509,13 +509,13 @@ Module MainWindowModule
                 ' Deferred while calibration tools are locked, the default layout is active, a
                 ' form is pending or a modal dialog is open. The flag stays set, so the request is
                 ' retried on every cycle until these conditions clear.
-                If AppState.ReloadAllRequested = True Then
+                If MelriZaCommonModule.ReloadAllRequested = True Then
                     If CalibrationTools.IsLocked = False And _
-                        AppState.IsDefaultLayout = False And _
-                        AppState.IsFormPending = False And _
+                        MelriZaCommonModule.IsDefaultLayout = False And _
+                        MelriZaCommonModule.IsFormPending = False And _
                         AppContext.AppContext.IsModalOpen = False Then
 
-                        AppState.ReloadAllRequested = False
+                        MelriZaCommonModule.ReloadAllRequested = False
 
                         ' Both stop calls can run when normal or manual logging and fixed area
                         ' logging are active together.
@@ -540,13 +540,13 @@ Module MainWindowModule
                         AppContext.AppContext.PollingEnabled = True
                     End If
                 End If
-                If AppState.IsImporting = True Then
+                If MelriZaCommonModule.IsImporting = True Then
                     If CalibrationTools.IsLocked = False And _
-                    AppState.IsDefaultLayout = False And _
-                    AppState.IsFormPending = False And _
+                    MelriZaCommonModule.IsDefaultLayout = False And _
+                    MelriZaCommonModule.IsFormPending = False And _
                     AppContext.AppContext.IsModalOpen = False Then
 
-                        AppState.IsImporting = False
+                        MelriZaCommonModule.IsImporting = False
 
                         If (LogService.IsLogging = True Or LogService.IsManualLogging = True) Then
 
@@ -568,13 +568,13 @@ Module MainWindowModule
 
                     End If
                 End If
-                If AppState.IsPrintPreview = True Then
+                If MelriZaCommonModule.IsPrintPreview = True Then
                     If CalibrationTools.IsLocked = False And _
-                    AppState.IsDefaultLayout = False And _
-                    AppState.IsFormPending = False And _
+                    MelriZaCommonModule.IsDefaultLayout = False And _
+                    MelriZaCommonModule.IsFormPending = False And _
                     AppContext.AppContext.IsModalOpen = False Then
 
-                        AppState.IsPrintPreview = False
+                        MelriZaCommonModule.IsPrintPreview = False
 
                         If (LogService.IsLogging = True Or LogService.IsManualLogging = True) Then
                             LogService.StopLogging(False)
@@ -595,7 +595,7 @@ Module MainWindowModule
                 End If
                 ' While IsLoaded is set, each cycle only drains the worker and never runs a poll
                 ' tick.
-                If AppState.IsLoaded Then
+                If MelriZaCommonModule.IsLoaded Then
                     AppContext.AppContext.PollingEnabled = False
 
                     Call PollingModule.WaitForPendingWorker()
@@ -605,7 +605,7 @@ Module MainWindowModule
                 Else
                     If AppContext.AppContext.PollingEnabled = True Then
 
-                        Call PollingModule.OnPollTick(AppState.IsGridVisible)
+                        Call PollingModule.OnPollTick(MelriZaCommonModule.IsGridVisible)
 
                     End If
                 End If
@@ -655,14 +655,14 @@ Module MainWindowModule
         If winIndSelectedItem > -1 Then
             If KnobController.IsCommunicating Then
                 'TEST DI USCITA POTENZIOMETRO SELEZIONATO
-                If AppState.ItemControllers(winIndSelectedItem).WinEditorForm.ActiveControl Is Nothing Then
+                If MelriZaCommonModule.ItemControllers(winIndSelectedItem).WinEditorForm.ActiveControl Is Nothing Then
                     For Each _
                         cwc As CtrlWinClass In _
-                        AppState.ControlCache(winIndSelectedItem).Values
+                        MelriZaCommonModule.ControlCache(winIndSelectedItem).Values
 
                         If cwc.Selected = True Then
                             If cwc.tipo = 6 Then
-                                Call AppState.ItemControllers(winIndSelectedItem).ExitControlEdit(cwc)
+                                Call MelriZaCommonModule.ItemControllers(winIndSelectedItem).ExitControlEdit(cwc)
                                 Exit For
                             End If
                         End If
@@ -670,19 +670,19 @@ Module MainWindowModule
                     Next
                 End If
             End If
-            If Not AppState.ItemControllers Is Nothing Then
+            If Not MelriZaCommonModule.ItemControllers Is Nothing Then
                 ' Guards the index against a controller array that is shorter than the window
                 ' index.
-                If AppState.ItemControllers.Length > winIndSelectedItem Then
-                    If AppState.ItemControllers(winIndSelectedItem).HasEditingControl() = True Then
-                        If AppState.ItemControllers(winIndSelectedItem).WinEditorForm.ActiveControl Is Nothing Then
+                If MelriZaCommonModule.ItemControllers.Length > winIndSelectedItem Then
+                    If MelriZaCommonModule.ItemControllers(winIndSelectedItem).HasEditingControl() = True Then
+                        If MelriZaCommonModule.ItemControllers(winIndSelectedItem).WinEditorForm.ActiveControl Is Nothing Then
                             Dim f_pot_0 As CtrlWinClass
                             For Each writerEntry As KeyValuePair(Of String, ValueWriterClass) In _
-                            AppState.ItemControllers(winIndSelectedItem).ValueWriters
+                            MelriZaCommonModule.ItemControllers(winIndSelectedItem).ValueWriters
                                 Dim cur_keys As String = Convert.ToString(writerEntry.Value.EditFreedomTextBox.Tag)
                                 Dim is_f_pot_0 As Boolean = False
                                 f_pot_0 = CalibrationTools.FindControlByKey(cur_keys, is_f_pot_0)
-                                AppState.ItemControllers(winIndSelectedItem).ExitControlEdit(f_pot_0)
+                                MelriZaCommonModule.ItemControllers(winIndSelectedItem).ExitControlEdit(f_pot_0)
                             Next
                         End If
                     End If
@@ -690,22 +690,22 @@ Module MainWindowModule
             End If
         End If
         '---------------------------------------------------------------------
-        If AppState.ActiveTabIndex <> 0 Then
+        If MelriZaCommonModule.ActiveTabIndex <> 0 Then
             If winIndSelectedItem > -1 Then
                 If KnobController.IsCommunicating Then
                     If winIndSelectedItem > -1 Then
-                        If Math.Sign(AppState.ActiveTabIndex) = 1 Then
+                        If Math.Sign(MelriZaCommonModule.ActiveTabIndex) = 1 Then
 
-                            AppState.ItemControllers(winIndSelectedItem).SendKeyCommand(107)
-                        ElseIf Math.Sign(AppState.ActiveTabIndex) = -1 Then
+                            MelriZaCommonModule.ItemControllers(winIndSelectedItem).SendKeyCommand(107)
+                        ElseIf Math.Sign(MelriZaCommonModule.ActiveTabIndex) = -1 Then
 
-                            AppState.ItemControllers(winIndSelectedItem).SendKeyCommand(109)
+                            MelriZaCommonModule.ItemControllers(winIndSelectedItem).SendKeyCommand(109)
 
                         End If
                     End If
                 End If
             End If
-            AppState.ActiveTabIndex = 0
+            MelriZaCommonModule.ActiveTabIndex = 0
         End If
 
 
@@ -722,44 +722,44 @@ Module MainWindowModule
         For Each unMdiChild In AppContext.AppContext.MainForm.PagesTabStrip.Tabs
             Try
                 Dim indice As Integer = 0
-                For k As Integer = 0 To CShort(UBound(AppState.FormStates))
-                    If AppState.FormStates(k).Loaded = True Then
-                        If AppState.ItemControllers(k).PageName = unMdiChild.Name Then
+                For k As Integer = 0 To CShort(UBound(MelriZaCommonModule.FormStates))
+                    If MelriZaCommonModule.FormStates(k).Loaded = True Then
+                        If MelriZaCommonModule.ItemControllers(k).PageName = unMdiChild.Name Then
                             indice = indice + 1
                         End If
                     End If
                 Next
-                If AppState.LastErrorCode = 1 Then
+                If MelriZaCommonModule.LastErrorCode = 1 Then
                     Dim ucx As UserControlTabContainer = CalibrationTools.FindPageByKey(unMdiChild.Name)
                     If unMdiChild.Tooltip <> unMdiChild.Name & " (" & CStr(ucx.GetBarManager().Bars.Count) & "," & CStr(indice) & ")" Then
                         unMdiChild.Tooltip = unMdiChild.Name & " (" & CStr(ucx.GetBarManager().Bars.Count) & "," & CStr(indice) & ")"
                     End If
 
-                    If AppState.TabContainers IsNot Nothing Then
+                    If MelriZaCommonModule.TabContainers IsNot Nothing Then
                         Dim activeKey As String = ActiveWindowProvider.GetActivePageKey()
-                        For i = 0 To AppState.TabContainers.Count - 1
-                            If AppState.TabContainers.Item(i).PageKey = activeKey Then
+                        For i = 0 To MelriZaCommonModule.TabContainers.Count - 1
+                            If MelriZaCommonModule.TabContainers.Item(i).PageKey = activeKey Then
 
-                                If AppState.LastErrorCode = 1 Then
+                                If MelriZaCommonModule.LastErrorCode = 1 Then
                                     ' The active container is moved only when its top no longer
                                     ' sits right under the tab strip. For example, with the strip
                                     ' at top 30 and height 25 and the status strip at 600, it gets
                                     ' top 55 and height 545.
-                                    If AppState.TabContainers.Item(i).Top <> _
+                                    If MelriZaCommonModule.TabContainers.Item(i).Top <> _
                                         AppContext.AppContext.MainForm.PagesTabStrip.Top + _
                                         AppContext.AppContext.MainForm.PagesTabStrip.Height Then
                                         Try
-                                            AppState.TabContainers.Item(i).Dock = DockStyle.None
-                                            AppState.TabContainers.Item(i).Top = AppContext.AppContext.MainForm.PagesTabStrip.Top + AppContext.AppContext.MainForm.PagesTabStrip.Height
-                                            AppState.TabContainers.Item(i).Height = AppContext.AppContext.MainForm.MainStatusStrip.Top - (AppContext.AppContext.MainForm.PagesTabStrip.Top + AppContext.AppContext.MainForm.PagesTabStrip.Height)
-                                            AppState.TabContainers.Item(i).Left = 0
-                                            AppState.TabContainers.Item(i).Width = AppContext.AppContext.MainForm.PagesTabStrip.Width
-                                            AppState.TabContainers.Item(i).Anchor = _
+                                            MelriZaCommonModule.TabContainers.Item(i).Dock = DockStyle.None
+                                            MelriZaCommonModule.TabContainers.Item(i).Top = AppContext.AppContext.MainForm.PagesTabStrip.Top + AppContext.AppContext.MainForm.PagesTabStrip.Height
+                                            MelriZaCommonModule.TabContainers.Item(i).Height = AppContext.AppContext.MainForm.MainStatusStrip.Top - (AppContext.AppContext.MainForm.PagesTabStrip.Top + AppContext.AppContext.MainForm.PagesTabStrip.Height)
+                                            MelriZaCommonModule.TabContainers.Item(i).Left = 0
+                                            MelriZaCommonModule.TabContainers.Item(i).Width = AppContext.AppContext.MainForm.PagesTabStrip.Width
+                                            MelriZaCommonModule.TabContainers.Item(i).Anchor = _
                                                 System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Bottom _
                                                 Or System.Windows.Forms.AnchorStyles.Right Or System.Windows.Forms.AnchorStyles.Top
-                                            AppState.TabContainers.Item(i).Visible = True
+                                            MelriZaCommonModule.TabContainers.Item(i).Visible = True
                                             Dim b_bb As DevComponents.DotNetBar.Bar
-                                            For Each b_bb In AppState.TabContainers.Item(i).GetBarManager().Bars
+                                            For Each b_bb In MelriZaCommonModule.TabContainers.Item(i).GetBarManager().Bars
                                                 b_bb.RecalcLayout()
                                             Next
                                         Catch ex As Exception
@@ -767,11 +767,11 @@ Module MainWindowModule
                                         End Try
                                     End If
                                 Else
-                                    AppState.TabContainers.Item(i).Visible = False
+                                    MelriZaCommonModule.TabContainers.Item(i).Visible = False
                                 End If
 
                             Else
-                                AppState.TabContainers.Item(i).Visible = False
+                                MelriZaCommonModule.TabContainers.Item(i).Visible = False
                             End If
                         Next
                     End If
@@ -803,8 +803,8 @@ Module MainWindowModule
             If AppContext.AppContext.MainForm.Enabled = True Then
                 AppContext.AppContext.MainForm.Enabled = False
             End If
-            If AppState.IsGridVisible = False Then
-                AppState.LeftBound = 1
+            If MelriZaCommonModule.IsGridVisible = False Then
+                MelriZaCommonModule.LeftBound = 1
             End If
             If LogService.IsLogging = False Then
 
@@ -874,7 +874,7 @@ Module MainWindowModule
         'o per tutte
         '------------------------------------------------------------------------
         Dim winclassdict As Dictionary(Of Integer, CtrlWinClass)
-        For Each winclassdict In AppState.ControlCache.Values
+        For Each winclassdict In MelriZaCommonModule.ControlCache.Values
             For Each mycwc As CtrlWinClass In winclassdict.Values
                 ' A negative window index applies the level to every control; otherwise only
                 ' controls of that window are changed.
@@ -898,27 +898,27 @@ Module MainWindowModule
 
         WorkspaceModule.IsExportPending = False
 
-        For Idx As Integer = 0 To CShort(UBound(AppState.FormStates))
-            If AppState.FormStates(Idx).Loaded Then
+        For Idx As Integer = 0 To CShort(UBound(MelriZaCommonModule.FormStates))
+            If MelriZaCommonModule.FormStates(Idx).Loaded Then
 
                 Dim blnclsException As Boolean = False
 
                 ' Windows that are not fully loaded are closed only when they are not MDI children
                 ' or not real children; loaded windows are always closed.
-                If AppState.ItemControllers(Idx).GetLoadStatus() <> CalibrationTools.LoadStatus.Loaded Then
-                    blnclsException = Not AppState.ItemControllers(Idx).IsMdiChild() Or Not AppState.FormStates(Idx).RealChild
+                If MelriZaCommonModule.ItemControllers(Idx).GetLoadStatus() <> CalibrationTools.LoadStatus.Loaded Then
+                    blnclsException = Not MelriZaCommonModule.ItemControllers(Idx).IsMdiChild() Or Not MelriZaCommonModule.FormStates(Idx).RealChild
                 End If
 
-                If AppState.ItemControllers(Idx).GetLoadStatus() = CalibrationTools.LoadStatus.Loaded Or blnclsException = True Then
+                If MelriZaCommonModule.ItemControllers(Idx).GetLoadStatus() = CalibrationTools.LoadStatus.Loaded Or blnclsException = True Then
                     Dim fclosing_ As New System.Windows.Forms.FormClosingEventArgs(CloseReason.ApplicationExitCall, False)
-                    AppState.ItemControllers(Idx).OnFormClosing(sender, fclosing_)
+                    MelriZaCommonModule.ItemControllers(Idx).OnFormClosing(sender, fclosing_)
                     ' One window that cancels stops the loop. The windows already closed stay
                     ' closed, the log is left open and the caller is told to cancel.
                     If fclosing_.Cancel = True Then
                         cancel_event_close = True
                         Exit For
                     End If
-                    AppState.ItemControllers(Idx).CloseWindow()
+                    MelriZaCommonModule.ItemControllers(Idx).CloseWindow()
 
                     Call CalibrationTools.ConfirmPendingChanges(Idx)
                 End If
@@ -947,7 +947,7 @@ Module MainWindowModule
         ' The update timer goes first so no tick runs against objects disposed below.
         UpdateTimer.Dispose()
 
-        If AppState.IsGridVisible = True Then
+        If MelriZaCommonModule.IsGridVisible = True Then
             PollingModule.StopCommunication()
         End If
 
@@ -963,9 +963,9 @@ Module MainWindowModule
 
         WorkspaceModule.DeleteWorkspaceFiles()
 
-        If AppState.ProgressValue = 3 Then
+        If MelriZaCommonModule.ProgressValue = 3 Then
             CalibrationNotifier.NotifyMainMenu(0)
-            AppState.ProgressValue = 4
+            MelriZaCommonModule.ProgressValue = 4
         End If
 
 
@@ -995,11 +995,11 @@ Module MainWindowModule
         ' Debounce: a key within 100 ms of the last handled key is ignored, and the ignored key
         ' does not move the timestamp. For example, keys at 5000, 5060 and 5110 ms give handled,
         ' ignored, handled.
-        If My.Computer.Clock.TickCount - AppState.MemoryLimit > 100 Then
+        If My.Computer.Clock.TickCount - MelriZaCommonModule.MemoryLimit > 100 Then
             Dim atleastoneconnected As Boolean = False
 
-            For i As Integer = 0 To UBound(AppState.FormStates)
-                If AppState.FormStates(i).Loaded = True Then
+            For i As Integer = 0 To UBound(MelriZaCommonModule.FormStates)
+                If MelriZaCommonModule.FormStates(i).Loaded = True Then
                     atleastoneconnected = True
                     Exit For
                 End If
@@ -1041,7 +1041,7 @@ Module MainWindowModule
                 Call ActiveWindowProvider.ShowDebugWindow(sender, Nothing)
             End If
 
-            AppState.MemoryLimit = My.Computer.Clock.TickCount
+            MelriZaCommonModule.MemoryLimit = My.Computer.Clock.TickCount
         End If
     End Sub
     '--------------------------------------------------------------------------
@@ -1092,10 +1092,10 @@ Module MainWindowModule
         If AppContext.AppContext.IsCommandBlocked() = True Then
             Exit Sub
         End If
-        If AppState.IsGridVisible = False Then
-            AppState.LeftBound = 1
+        If MelriZaCommonModule.IsGridVisible = False Then
+            MelriZaCommonModule.LeftBound = 1
         Else
-            AppState.LeftBound = 2
+            MelriZaCommonModule.LeftBound = 2
         End If
 
     End Sub
@@ -1126,7 +1126,7 @@ Module MainWindowModule
         ' builds it. _searchPosition indexes this list, so adding or removing controls between
         ' searches shifts what a stored position refers to.
         Dim pot_list As New List(Of CtrlWinClass)
-        For Each dictElement In AppState.ControlCache.Values
+        For Each dictElement In MelriZaCommonModule.ControlCache.Values
             For Each c In dictElement.Values
                 pot_list.Add(c.Clone)
             Next
@@ -1230,20 +1230,20 @@ Module MainWindowModule
 
         ' Windows with no page name are activated without changing tab. Selection of the control
         ' itself happens only in normal communication mode.
-        If AppState.ItemControllers(iWinC).PageName <> "" Then
-            MainTabStrip.SelectedTab = MainTabStrip.Tabs.Item(AppState.ItemControllers(iWinC).PageName)
+        If MelriZaCommonModule.ItemControllers(iWinC).PageName <> "" Then
+            MainTabStrip.SelectedTab = MainTabStrip.Tabs.Item(MelriZaCommonModule.ItemControllers(iWinC).PageName)
             MainTabStrip.RecalcLayout()
         End If
         CalibrationTools.ActivateWindowByIndex(iWinC)
 
         Dim statoform As DisplayFormStateClass.DISPLAYFORMMODE
-        statoform = AppState.FormStates(iWinC).Sottomodalita_comunicazione
+        statoform = MelriZaCommonModule.FormStates(iWinC).Sottomodalita_comunicazione
 
         Select Case statoform
 
             Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_NORMALE
 
-                AppState.ItemControllers(iWinC).SelectControl(b_ccc_local)
+                MelriZaCommonModule.ItemControllers(iWinC).SelectControl(b_ccc_local)
 
         End Select
     End Sub
@@ -1257,7 +1257,7 @@ Module MainWindowModule
         ' Asks again until the name passes TabNameIsOK and no existing tab has that name; an empty
         ' name or a skip ends without adding a tab.
         Do
-            strname = MessageBoxHelper.ShowInputDialog(AppContext.AppContext.DialogOwner, AppContext.AppContext.PrimaryDialogResource, AppContext.AppContext.SecondaryDialogResource, AppState.OperatorName, 6, dta, "", "", skipflag, False)
+            strname = MessageBoxHelper.ShowInputDialog(AppContext.AppContext.DialogOwner, AppContext.AppContext.PrimaryDialogResource, AppContext.AppContext.SecondaryDialogResource, MelriZaCommonModule.OperatorName, 6, dta, "", "", skipflag, False)
             If strname = "" Or skipflag = True Then
                 Exit Sub
             End If
@@ -1266,8 +1266,8 @@ Module MainWindowModule
                 tab1.Name = strname
                 tab1.Text = strname
 
-                tab1.TabFont = New System.Drawing.Font(MainTabStrip.Font.FontFamily, FontModule.GetCustomFontSize(AppState.ZoomFactor))
-                tab1.SelectedTabFont = New System.Drawing.Font(MainTabStrip.Font.FontFamily, FontModule.GetCustomFontSize(AppState.ZoomFactor))
+                tab1.TabFont = New System.Drawing.Font(MainTabStrip.Font.FontFamily, FontModule.GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
+                tab1.SelectedTabFont = New System.Drawing.Font(MainTabStrip.Font.FontFamily, FontModule.GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
                 tab1.PredefinedColor = DevComponents.DotNetBar.eTabItemColor.Blue
 
                 AddHandler tab1.DoubleClick, AddressOf OnTabDoubleClick
@@ -1312,8 +1312,8 @@ Module MainWindowModule
             tabAll.Name = GetHiddenTabName()
             tabAll.Text = GetHiddenTabName()
 
-            tabAll.TabFont = New System.Drawing.Font(MainTabStrip.Font.FontFamily, FontModule.GetCustomFontSize(AppState.ZoomFactor))
-            tabAll.SelectedTabFont = New System.Drawing.Font(MainTabStrip.Font.FontFamily, FontModule.GetCustomFontSize(AppState.ZoomFactor))
+            tabAll.TabFont = New System.Drawing.Font(MainTabStrip.Font.FontFamily, FontModule.GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
+            tabAll.SelectedTabFont = New System.Drawing.Font(MainTabStrip.Font.FontFamily, FontModule.GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
             tabAll.PredefinedColor = DevComponents.DotNetBar.eTabItemColor.Blue
             tabAll.Visible = False
 
@@ -1341,7 +1341,7 @@ Module MainWindowModule
         Dim myuctc As UserControlTabContainer = CalibrationTools.FindPageByKey(mySender.Name)
         Dim dta() As String = {}
         Dim skipflag As Boolean
-        Dim strname As String = MessageBoxHelper.ShowInputDialog(AppContext.AppContext.DialogOwner, AppContext.AppContext.PrimaryDialogResource, AppContext.AppContext.SecondaryDialogResource, AppState.OperatorName, 7, dta, mySender.Name, "", skipflag, False)
+        Dim strname As String = MessageBoxHelper.ShowInputDialog(AppContext.AppContext.DialogOwner, AppContext.AppContext.PrimaryDialogResource, AppContext.AppContext.SecondaryDialogResource, MelriZaCommonModule.OperatorName, 7, dta, mySender.Name, "", skipflag, False)
         If FileModule.TabNameIsOK(strname) And skipflag = False And strname <> "" Then
 
             mySender.Text = strname
@@ -1349,11 +1349,11 @@ Module MainWindowModule
             MainTabStrip.SelectedTab = mySender
             myuctc.PageKey = strname
 
-            For Idx As Integer = 0 To CShort(UBound(AppState.FormStates))
-                If AppState.FormStates(Idx).Loaded Then
+            For Idx As Integer = 0 To CShort(UBound(MelriZaCommonModule.FormStates))
+                If MelriZaCommonModule.FormStates(Idx).Loaded Then
 
-                    If AppState.ItemControllers(Idx).PageName = old_name Then
-                        AppState.ItemControllers(Idx).PageName = strname
+                    If MelriZaCommonModule.ItemControllers(Idx).PageName = old_name Then
+                        MelriZaCommonModule.ItemControllers(Idx).PageName = strname
                     End If
 
                 End If
@@ -1387,25 +1387,25 @@ Module MainWindowModule
 
             Dim bargood_cbnel_mntab As Integer
 
-            For bargood_cbnel_mntab = 0 To CShort(UBound(AppState.FormStates))
-                If AppState.FormStates(bargood_cbnel_mntab).Loaded Then
+            For bargood_cbnel_mntab = 0 To CShort(UBound(MelriZaCommonModule.FormStates))
+                If MelriZaCommonModule.FormStates(bargood_cbnel_mntab).Loaded Then
                     ' First pass: hides windows that belong to another real page. Windows with no
                     ' page or on the hidden tab are left alone.
-                    If AppState.ItemControllers(bargood_cbnel_mntab).PageName <> "" And _
-                        AppState.ItemControllers(bargood_cbnel_mntab).PageName <> ActiveWindowProvider.GetActivePageKey() _
-                        And AppState.ItemControllers(bargood_cbnel_mntab).PageName <> GetHiddenTabName() Then
-                        AppState.ItemControllers(bargood_cbnel_mntab).SetVisibleInPage(False)
+                    If MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).PageName <> "" And _
+                        MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).PageName <> ActiveWindowProvider.GetActivePageKey() _
+                        And MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).PageName <> GetHiddenTabName() Then
+                        MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).SetVisibleInPage(False)
                     End If
                 End If
             Next
 
-            For bargood_cbnel_mntab = 0 To CShort(UBound(AppState.FormStates))
-                If AppState.FormStates(bargood_cbnel_mntab).Loaded Then
-                    If AppState.ItemControllers(bargood_cbnel_mntab).PageName = ActiveWindowProvider.GetActivePageKey() Or _
-                    AppState.ItemControllers(bargood_cbnel_mntab).PageName = GetHiddenTabName() Then
+            For bargood_cbnel_mntab = 0 To CShort(UBound(MelriZaCommonModule.FormStates))
+                If MelriZaCommonModule.FormStates(bargood_cbnel_mntab).Loaded Then
+                    If MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).PageName = ActiveWindowProvider.GetActivePageKey() Or _
+                    MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).PageName = GetHiddenTabName() Then
                         ' In the LastErrorCode 1 layout a window is shown through its bar in the
                         ' active page's container. Windows with no bar there are left unchanged.
-                        If AppState.LastErrorCode = 1 Then
+                        If MelriZaCommonModule.LastErrorCode = 1 Then
                             Dim msuciNew As UserControlTabContainer = CalibrationTools.FindPageByKey(ActiveWindowProvider.GetActivePageKey())
 
                             Dim bb As DevComponents.DotNetBar.Bar = msuciNew.GetBarFromWindowIndex(bargood_cbnel_mntab)
@@ -1414,15 +1414,15 @@ Module MainWindowModule
                                     bb.Visible = True
                                     bb.RecalcLayout()
                                     CType(bb, Control).Refresh()
-                                    AppState.ItemControllers(bargood_cbnel_mntab).SetVisibleInPage(True)
-                                    AppState.ItemControllers(bargood_cbnel_mntab).SetBarVisible(True)
+                                    MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).SetVisibleInPage(True)
+                                    MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).SetBarVisible(True)
                                 Else
-                                    AppState.ItemControllers(bargood_cbnel_mntab).SetVisibleInPage(True)
-                                    AppState.ItemControllers(bargood_cbnel_mntab).SetBarVisible(True)
+                                    MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).SetVisibleInPage(True)
+                                    MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).SetBarVisible(True)
                                 End If
                             End If
                         Else
-                            AppState.ItemControllers(bargood_cbnel_mntab).SetVisibleInPage(True)
+                            MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).SetVisibleInPage(True)
                         End If
                     End If
                 End If
@@ -1451,33 +1451,33 @@ Module MainWindowModule
             MainTabStrip.RecalcLayout()
             MainTabStrip.Refresh()
 
-            If AppState.TabContainers IsNot Nothing Then
+            If MelriZaCommonModule.TabContainers IsNot Nothing Then
                 Dim i As Integer
                 Dim activeKey As String = ActiveWindowProvider.GetActivePageKey()
 
-                For i = 0 To AppState.TabContainers.Count - 1
-                    If AppState.TabContainers.Item(i).PageKey = activeKey Then
-                        If AppState.LastErrorCode = 1 Then
+                For i = 0 To MelriZaCommonModule.TabContainers.Count - 1
+                    If MelriZaCommonModule.TabContainers.Item(i).PageKey = activeKey Then
+                        If MelriZaCommonModule.LastErrorCode = 1 Then
                             Try
-                                AppState.TabContainers.Item(i).Dock = DockStyle.None
+                                MelriZaCommonModule.TabContainers.Item(i).Dock = DockStyle.None
 
 
                                 ' The active container sits right under the tab strip. Its height
                                 ' runs to the splitter when the splitter is docked at the bottom
                                 ' and expanded. Otherwise it runs to whichever status strip is
                                 ' visible, the primary one first.
-                                AppState.TabContainers.Item(i).Top = MainTabStrip.Top + MainTabStrip.Height
+                                MelriZaCommonModule.TabContainers.Item(i).Top = MainTabStrip.Top + MainTabStrip.Height
 
                                 If AppContext.AppContext.UseSplitterLayout Then
                                     If SideSplitter.Expanded Then
                                         If CType(SideSplitter, System.Windows.Forms.Splitter).Dock = DockStyle.Bottom Then
-                                            AppState.TabContainers.Item(i).Left = MainTabStrip.Left
-                                            AppState.TabContainers.Item(i).Width = MainTabStrip.Width
+                                            MelriZaCommonModule.TabContainers.Item(i).Left = MainTabStrip.Left
+                                            MelriZaCommonModule.TabContainers.Item(i).Width = MainTabStrip.Width
 
-                                            AppState.TabContainers.Item(i).Height = SideSplitter.Top - MainTabStrip.Top - MainTabStrip.Height
+                                            MelriZaCommonModule.TabContainers.Item(i).Height = SideSplitter.Top - MainTabStrip.Top - MainTabStrip.Height
 
                                         ElseIf CType(SideSplitter, System.Windows.Forms.Splitter).Dock = DockStyle.Right Then
-                                            AppState.TabContainers.Item(i).Left = MainTabStrip.Left
+                                            MelriZaCommonModule.TabContainers.Item(i).Left = MainTabStrip.Left
                                             Dim statusTopVBar As Integer
                                             If PrimaryStatusStrip.Visible = True Then
                                                 statusTopVBar = PrimaryStatusStrip.Top
@@ -1485,24 +1485,24 @@ Module MainWindowModule
                                                 statusTopVBar = SecondaryStatusStrip.Top
                                             End If
 
-                                            AppState.TabContainers.Item(i).Height = statusTopVBar - _
+                                            MelriZaCommonModule.TabContainers.Item(i).Height = statusTopVBar - _
                                                 (MainTabStrip.Top + MainTabStrip.Height)
 
                                             ' For example, a 1200 px strip, a 6 px splitter and a
                                             ' 300 px content panel leave a 894 px wide container.
-                                            AppState.TabContainers.Item(i).Width = (MainTabStrip.Width - SideSplitter.Width - ContentPanel.Width)
+                                            MelriZaCommonModule.TabContainers.Item(i).Width = (MainTabStrip.Width - SideSplitter.Width - ContentPanel.Width)
 
 
                                         End If
                                     Else
                                         If CType(SideSplitter, System.Windows.Forms.Splitter).Dock = DockStyle.Bottom Then
-                                            AppState.TabContainers.Item(i).Width = MainTabStrip.Width
+                                            MelriZaCommonModule.TabContainers.Item(i).Width = MainTabStrip.Width
 
-                                            AppState.TabContainers.Item(i).Height = MainTabStrip.Height
+                                            MelriZaCommonModule.TabContainers.Item(i).Height = MainTabStrip.Height
 
                                         ElseIf CType(SideSplitter, System.Windows.Forms.Splitter).Dock = DockStyle.Right Then
 
-                                            AppState.TabContainers.Item(i).Width = MainTabStrip.Width - SideSplitter.Width
+                                            MelriZaCommonModule.TabContainers.Item(i).Width = MainTabStrip.Width - SideSplitter.Width
 
 
                                             Dim statusTopVBar As Integer
@@ -1512,7 +1512,7 @@ Module MainWindowModule
                                                 statusTopVBar = SecondaryStatusStrip.Top
                                             End If
 
-                                            AppState.TabContainers.Item(i).Height = statusTopVBar - _
+                                            MelriZaCommonModule.TabContainers.Item(i).Height = statusTopVBar - _
                                                 (MainTabStrip.Top + MainTabStrip.Height)
 
 
@@ -1522,78 +1522,78 @@ Module MainWindowModule
                                 Else
 
 
-                                    AppState.TabContainers.Item(i).Left = MainTabStrip.Left
-                                    AppState.TabContainers.Item(i).Width = MainTabStrip.Width
+                                    MelriZaCommonModule.TabContainers.Item(i).Left = MainTabStrip.Left
+                                    MelriZaCommonModule.TabContainers.Item(i).Width = MainTabStrip.Width
                                     Dim statusTopVBar As Integer
                                     If PrimaryStatusStrip.Visible = True Then
                                         statusTopVBar = PrimaryStatusStrip.Top
                                     Else
                                         statusTopVBar = SecondaryStatusStrip.Top
                                     End If
-                                    AppState.TabContainers.Item(i).Height = statusTopVBar - _
+                                    MelriZaCommonModule.TabContainers.Item(i).Height = statusTopVBar - _
                                         (MainTabStrip.Top + MainTabStrip.Height)
 
                                 End If
 
 
-                                AppState.TabContainers.Item(i).Anchor = System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Bottom _
+                                MelriZaCommonModule.TabContainers.Item(i).Anchor = System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Bottom _
                                    Or System.Windows.Forms.AnchorStyles.Right Or System.Windows.Forms.AnchorStyles.Top
 
-                                AppState.TabContainers.Item(i).Visible = True
+                                MelriZaCommonModule.TabContainers.Item(i).Visible = True
                                 Dim b_b As DevComponents.DotNetBar.Bar
-                                For Each b_b In AppState.TabContainers.Item(i).GetBarManager().Bars
+                                For Each b_b In MelriZaCommonModule.TabContainers.Item(i).GetBarManager().Bars
                                     b_b.RecalcLayout()
                                 Next
                             Catch ex As Exception
                                 SuperDebugPrint(ex.Message)
                             End Try
                         Else
-                            AppState.TabContainers.Item(i).Visible = _
+                            MelriZaCommonModule.TabContainers.Item(i).Visible = _
                                 False
                         End If
                     Else
-                        AppState.TabContainers.Item(i).Visible = _
+                        MelriZaCommonModule.TabContainers.Item(i).Visible = _
                                 False
                     End If
                 Next
             End If
         End If
         '---------------------------------------------------------------
-        If AppState.FixedAreaContainer IsNot Nothing Then
+        If MelriZaCommonModule.FixedAreaContainer IsNot Nothing Then
             Try
-                AppState.FixedAreaContainer.Dock = DockStyle.None
+                MelriZaCommonModule.FixedAreaContainer.Dock = DockStyle.None
                 If CType(SideSplitter, System.Windows.Forms.Splitter).Dock = DockStyle.Bottom Then
 
-                    AppState.FixedAreaContainer.Top = 0
-                    AppState.FixedAreaContainer.Left = ContentPanel.Left
+                    MelriZaCommonModule.FixedAreaContainer.Top = 0
+                    MelriZaCommonModule.FixedAreaContainer.Left = ContentPanel.Left
 
 
                 ElseIf CType(SideSplitter, System.Windows.Forms.Splitter).Dock = DockStyle.Right Then
-                    AppState.FixedAreaContainer.Left = 0
+                    MelriZaCommonModule.FixedAreaContainer.Left = 0
 
                 End If
                 If SideStatusStrip.Visible = True Then
                     ' The side status strip, when visible, takes its width out of the fixed area.
-                    AppState.FixedAreaContainer.Width = ContentPanel.Width - SideStatusStrip.Width
+                    MelriZaCommonModule.FixedAreaContainer.Width = ContentPanel.Width - SideStatusStrip.Width
 
                 Else
-                    AppState.FixedAreaContainer.Width = ContentPanel.Width
+                    MelriZaCommonModule.FixedAreaContainer.Width = ContentPanel.Width
 
                 End If
 
-                AppState.FixedAreaContainer.Height = ContentPanel.Height
-                AppState.FixedAreaContainer.Anchor = System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Bottom _
+                MelriZaCommonModule.FixedAreaContainer.Height = ContentPanel.Height
+                MelriZaCommonModule.FixedAreaContainer.Anchor = System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Bottom _
                    Or System.Windows.Forms.AnchorStyles.Right Or System.Windows.Forms.AnchorStyles.Top
-                AppState.FixedAreaContainer.Visible = True
+                MelriZaCommonModule.FixedAreaContainer.Visible = True
                 Dim b_b As DevComponents.DotNetBar.Bar
-                For Each b_b In AppState.FixedAreaContainer.GetBarManager().Bars
+                For Each b_b In MelriZaCommonModule.FixedAreaContainer.GetBarManager().Bars
                     b_b.RecalcLayout()
                 Next
             Catch ex As Exception
                 SuperDebugPrint(ex.Message)
             End Try
             ' A second layout pass that runs even when the positioning above threw.
-            For Each b_bb As DevComponents.DotNetBar.Bar In AppState.FixedAreaContainer.GetBarManager().Bars
+            For Each b_bb As DevComponents.DotNetBar.Bar In MelriZaCommonModule.FixedAreaContainer.GetBarManager().Bars
                 b_bb.RecalcLayout()
             Next
 
@@ -1603,13 +1603,13 @@ Module MainWindowModule
     Public Sub ShowTabPages()
         ' Nothing changes while any page is still pending.
         If CalibrationTools.CountPendingPages() > 0 Then Exit Sub
-        If AppState.LastErrorCode = 1 Then
+        If MelriZaCommonModule.LastErrorCode = 1 Then
             MainWindowModule.ArrangeTabContainers()
         Else
             Dim myvi As Integer
-            For myvi = 0 To AppState.TabContainers.Count - 1
-                AppState.TabContainers.Item(myvi).Visible = False
-                AppState.TabContainers.Item(myvi).AttivaDocumentiTabbati()
+            For myvi = 0 To MelriZaCommonModule.TabContainers.Count - 1
+                MelriZaCommonModule.TabContainers.Item(myvi).Visible = False
+                MelriZaCommonModule.TabContainers.Item(myvi).AttivaDocumentiTabbati()
             Next
         End If
         CalibrationTools.ApplyBackground(My.Resources.logo_200_2015)
@@ -1637,9 +1637,9 @@ Module MainWindowModule
         For cntgen As Integer = 0 To 100
             Dim tb As Integer = 0
 
-            For CNTYOP As Integer = 0 To CShort(UBound(AppState.FormStates))
-                If AppState.FormStates(CNTYOP).Loaded = True Then
-                    If AppState.ItemControllers(CNTYOP).PageName = ActiveWindowProvider.GetActivePageKey() Then
+            For CNTYOP As Integer = 0 To CShort(UBound(MelriZaCommonModule.FormStates))
+                If MelriZaCommonModule.FormStates(CNTYOP).Loaded = True Then
+                    If MelriZaCommonModule.ItemControllers(CNTYOP).PageName = ActiveWindowProvider.GetActivePageKey() Then
                         tb = tb + 1
                     End If
                 End If
@@ -1649,11 +1649,11 @@ Module MainWindowModule
             End If
             ' Bounded by ItemControllers but indexes FormStates, so FormStates must be at least as
             ' long.
-            For CNTYOP As Integer = 0 To UBound(AppState.ItemControllers)
-                If AppState.FormStates(CNTYOP).Loaded = True Then
-                    If Not AppState.ItemControllers(CNTYOP) Is Nothing Then
-                        If AppState.ItemControllers(CNTYOP).PageName = ActiveWindowProvider.GetActivePageKey() Then
-                            AppState.ItemControllers(CNTYOP).CloseWindow()
+            For CNTYOP As Integer = 0 To UBound(MelriZaCommonModule.ItemControllers)
+                If MelriZaCommonModule.FormStates(CNTYOP).Loaded = True Then
+                    If Not MelriZaCommonModule.ItemControllers(CNTYOP) Is Nothing Then
+                        If MelriZaCommonModule.ItemControllers(CNTYOP).PageName = ActiveWindowProvider.GetActivePageKey() Then
+                            MelriZaCommonModule.ItemControllers(CNTYOP).CloseWindow()
                         End If
                     End If
                 End If
@@ -1680,7 +1680,7 @@ Module MainWindowModule
 
             dta = {textdev}
 
-            Call MessageBoxHelper.ShowMessageDialog(AppContext.AppContext.DialogOwner, AppContext.AppContext.PrimaryDialogResource, AppContext.AppContext.SecondaryDialogResource, AppState.OperatorName, MsgBoxStyle.OkOnly, 146, dta)
+            Call MessageBoxHelper.ShowMessageDialog(AppContext.AppContext.DialogOwner, AppContext.AppContext.PrimaryDialogResource, AppContext.AppContext.SecondaryDialogResource, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 146, dta)
         End If
 
     End Sub
@@ -1700,33 +1700,33 @@ Module MainWindowModule
 
         ' Closes every window whose page no longer exists. Pending changes are confirmed only when
         ' the closing handler did not cancel, but the window is closed either way.
-        For idxCurForm As Integer = 0 To CShort(UBound(AppState.FormStates))
-            If AppState.FormStates(idxCurForm).Loaded = True Then
-                If AppState.ItemControllers(idxCurForm).PageName <> "" Then
-                    If MainTabStrip.Tabs.Contains(AppState.ItemControllers(idxCurForm).PageName) = False Then
+        For idxCurForm As Integer = 0 To CShort(UBound(MelriZaCommonModule.FormStates))
+            If MelriZaCommonModule.FormStates(idxCurForm).Loaded = True Then
+                If MelriZaCommonModule.ItemControllers(idxCurForm).PageName <> "" Then
+                    If MainTabStrip.Tabs.Contains(MelriZaCommonModule.ItemControllers(idxCurForm).PageName) = False Then
 
                         Dim dummycancel As New System.Windows.Forms.FormClosingEventArgs(CloseReason.None, False)
-                        AppState.ItemControllers(idxCurForm).OnFormClosing(e, dummycancel)
+                        MelriZaCommonModule.ItemControllers(idxCurForm).OnFormClosing(e, dummycancel)
                         If dummycancel.Cancel = False Then
 
                             Call CalibrationTools.ConfirmPendingChanges(idxCurForm)
 
                         End If
 
-                        AppState.ItemControllers(idxCurForm).CloseWindow()
+                        MelriZaCommonModule.ItemControllers(idxCurForm).CloseWindow()
 
                     End If
                 End If
             End If
 
         Next
-        If AppState.LastErrorCode = 1 Then
+        If MelriZaCommonModule.LastErrorCode = 1 Then
             Dim i As Integer
-            For i = 0 To AppState.TabContainers.Count - 1
-                If MainTabStrip.Tabs.Contains(AppState.TabContainers.Item(i).PageKey) = False Then
+            For i = 0 To MelriZaCommonModule.TabContainers.Count - 1
+                If MainTabStrip.Tabs.Contains(MelriZaCommonModule.TabContainers.Item(i).PageKey) = False Then
                     ' Only the first orphaned container is removed, which assumes one tab is
                     ' removed per event; the Exit For also keeps RemoveAt from shifting the loop.
-                    AppState.TabContainers.RemoveAt(i)
+                    MelriZaCommonModule.TabContainers.RemoveAt(i)
                     Exit For
                 End If
             Next

@@ -20,7 +20,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
     Public Function verifica_grafico_possibile() As Boolean
         Dim min, max As Double
         Dim riga As DataRow
-        riga = W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(_currentIndex).CalibrationArrayElementValuesDataRow
+        riga = MelriZaCommonModule.FormStates(_currentIndex).CalibrationArrayElementValuesDataRow
         Select Case CInt(riga.Item("Type"))
             Case 2, 4, 62, 64, 72, 74
                 'asse orizzontale, X
@@ -58,10 +58,10 @@ Partial Public Class Controllo_tipo_CalibrationArray
     ''' cells here does not rebuild the selection or the toolbar state.
     ''' </summary>
     Private Sub ProcessSelectionChangeSilently()
-        W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(_currentIndex).selchange_proibito = True
+        MelriZaCommonModule.FormStates(_currentIndex).selchange_proibito = True
         UpdateCellColors(True, False)
 
-        W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(_currentIndex).selchange_proibito = False
+        MelriZaCommonModule.FormStates(_currentIndex).selchange_proibito = False
     End Sub
 
     ''' <summary>
@@ -97,7 +97,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
     Private Sub UpdateToolbarForSelection()
         Dim selectedcell As DataGridViewCell
 
-        If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(_currentIndex).selchange_proibito = True Then Exit Sub
+        If MelriZaCommonModule.FormStates(_currentIndex).selchange_proibito = True Then Exit Sub
 
         Dim forced_repaint As Boolean
 
@@ -119,7 +119,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
         ' BUTTON03 is hidden on read-only forms. When shown, it is enabled only if forced_repaint
         ' came back True.
-        SetToolbarItemVisibility(Me.ToolStripVettore.Items.Item("BUTTON03"), Not W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(_currentIndex).Base.ReadOnlyFlag)
+        SetToolbarItemVisibility(Me.ToolStripVettore.Items.Item("BUTTON03"), Not MelriZaCommonModule.FormStates(_currentIndex).Base.ReadOnlyFlag)
         SetToolbarItemEnable(Me.ToolStripVettore.Items.Item("BUTTON03"), forced_repaint)
 
     End Sub
@@ -186,7 +186,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                     ' This reads CURSOREX from FormStates, not this control's public CURSOREX
                     ' field. The scan runs from the last column down, so among headers within 0.01
                     ' of the cursor the highest index is found first.
-                    If Math.Abs(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(_currentIndex).CURSOREX - ParseCellValue(GetHeaderText(0, i))) < 0.01 Then
+                    If Math.Abs(MelriZaCommonModule.FormStates(_currentIndex).CURSOREX - ParseCellValue(GetHeaderText(0, i))) < 0.01 Then
                         ' If the current column already matches, the loop does not exit and keeps
                         ' scanning. A lower column whose header is also within 0.01 can then still
                         ' be selected.
@@ -204,7 +204,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             Case 2
                 For i = GetColumnCount() To 1 Step -1
 
-                    If Math.Abs(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(_currentIndex).CURSOREX - ParseCellValue(GetHeaderText(0, i))) < 0.01 Then
+                    If Math.Abs(MelriZaCommonModule.FormStates(_currentIndex).CURSOREX - ParseCellValue(GetHeaderText(0, i))) < 0.01 Then
                         If IsRowVisible(user_Row) And Not GetGridRowIsDisplayed(user_Row) Then
                             SetGridTopRow(user_Row)
                         End If
@@ -222,7 +222,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 ' keeps the user's column.
                 For i = GetRowCount() To 1 Step -1
 
-                    If Math.Abs(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(_currentIndex).CURSOREX - ParseCellValue(GetHeaderText(i, 0))) < 0.01 Then
+                    If Math.Abs(MelriZaCommonModule.FormStates(_currentIndex).CURSOREX - ParseCellValue(GetHeaderText(i, 0))) < 0.01 Then
                         If IsRowVisible(i) And Not GetGridRowIsDisplayed(i) Then
                             SetGridTopRow(i)
                         End If
@@ -237,7 +237,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
         End Select
 
-        W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(_currentIndex).LastDato_Graph = "no"
+        MelriZaCommonModule.FormStates(_currentIndex).LastDato_Graph = "no"
         _isChartMouseDown = False
 
     End Sub
@@ -419,10 +419,10 @@ Partial Public Class Controllo_tipo_CalibrationArray
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub LocalizeControls()
-        W7kHE9rWcbWLx9JQ3mTM.AppState.AllowEdit = False
-        If W7kHE9rWcbWLx9JQ3mTM.AppState.IsDefaultLayout Then W7kHE9rWcbWLx9JQ3mTM.AppState.IsDefaultLayout = False
+        MelriZaCommonModule.AllowEdit = False
+        If MelriZaCommonModule.IsDefaultLayout Then MelriZaCommonModule.IsDefaultLayout = False
 
-        Carico_lingua_form(AppContext.AppContext.LanguageId, W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName, Me, Me.Name, False)
+        Carico_lingua_form(AppContext.AppContext.LanguageId, MelriZaCommonModule.OperatorName, Me, Me.Name, False)
 
 
         AbsCheckBox.Text = AppContext.AppContext.GetLocalizedString("CalibrationArrayControl", "EDITOPTIONS_ALGCHECKBOX", Nothing)
@@ -458,7 +458,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         ' If Courier New is not installed, the grid keeps its current font.
         If Presente_font(m_fontfamily) = True Then
             Dim x As Font
-            x = New System.Drawing.Font(m_fontfamily, GetCustomFontSize(W7kHE9rWcbWLx9JQ3mTM.AppState.ZoomFactor))
+            x = New System.Drawing.Font(m_fontfamily, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
             Grid_New.Font = x
         End If
     End Sub
@@ -570,7 +570,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         ' This replaces whatever image AddToolbarButton assigned to BUTTON201.
         ToolStripVettore.Items("BUTTON201").Image = My.Resources.follow16
         ' BUTTON201 is marked inactive when PreviousIndex is 0.
-        If W7kHE9rWcbWLx9JQ3mTM.AppState.PreviousIndex = 0 Then
+        If MelriZaCommonModule.PreviousIndex = 0 Then
             MenuChecks.MenuItemChecks.MarkInactive(ToolStripVettore.Items("BUTTON201"))
         Else
             MenuChecks.MenuItemChecks.MarkActive(ToolStripVettore.Items("BUTTON201"))

@@ -56,7 +56,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         Dim key_code As String = "BUTTON" & Strings.Right("0" & LTrim(Str(index)), NumberOfDig)
         Dim newkey = key_code
         Dim used_default As Boolean
-        Dim LocalString As String = EvneZa.GetMenuItem(AppContext.AppContext.LoadedXMLDialogFile, key, AppState.OperatorName, key_code, "", Nothing, used_default)
+        Dim LocalString As String = EvneZa.GetMenuItem(AppContext.AppContext.LoadedXMLDialogFile, key, MelriZaCommonModule.OperatorName, key_code, "", Nothing, used_default)
         ' The key code itself is the label unless GetMenuItem sets used_default.
         If used_default Then newkey = LocalString
         item = ToolStripVettore.Items.Add("")
@@ -89,7 +89,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         Dim key_code As String = "BUTTON" & Strings.Right("0" & Trim(Str(index)), 2)
         Dim newkey = key_code
         Dim used_default As Boolean
-        Dim LocalString As String = EvneZa.GetMenuItem(AppContext.AppContext.LoadedXMLDialogFile, key, AppState.OperatorName, key_code, "", Nothing, used_default)
+        Dim LocalString As String = EvneZa.GetMenuItem(AppContext.AppContext.LoadedXMLDialogFile, key, MelriZaCommonModule.OperatorName, key_code, "", Nothing, used_default)
 
         If used_default Then newkey = LocalString
         MenuStrip2d.Items.Add(newkey)
@@ -193,12 +193,12 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
             ' Set for the length of the edit and cleared at the end whether or not the edit was
             ' accepted.
-            AppState.FormStates(local_controller).selchange_proibito = True
+            MelriZaCommonModule.FormStates(local_controller).selchange_proibito = True
 
             ' Buffer for the table bytes, built from num_bytes_tabella and handed to the edit
             ' service.
             Dim debug_matrix As Byte() = {}
-            CreaTabella0Based(debug_matrix, AppState.FormStates(_currentIndex).Base.num_bytes_tabella)
+            CreaTabella0Based(debug_matrix, MelriZaCommonModule.FormStates(_currentIndex).Base.num_bytes_tabella)
             Dim local_modified_bytes As CalneZa.EvneZa.ModifiedByteInfo()
             local_modified_bytes = {}
 
@@ -211,7 +211,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             ' Bp2Count and the column count with Bp1Count.
             AppContext.AppContext.GridFilterService.InizializzaDati( _
                 0, _
-                AppState.FormStates(local_controller).Base, _
+                MelriZaCommonModule.FormStates(local_controller).Base, _
                 local_modified_bytes, _
                 AppContext.AppContext.MainProtocolArray(0).ECTCommObj, _
                 AppContext.AppContext.DeviceCatalog, _
@@ -219,12 +219,12 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 mObjectDescriptor, _
                 AppContext.AppContext.LoadedXMLDialogFile, _
                 AppContext.AppContext.UserControlDialogKey, _
-                AppState.OperatorName, _
-                AppState.ThresholdLevel, _
+                MelriZaCommonModule.OperatorName, _
+                MelriZaCommonModule.ThresholdLevel, _
                 mArrayContent, _
                 debug_matrix, _
                 local_localupdategrid, _
-                AppContext.AppContext.MainProtocolArray(0).ECTCommObj.DevIDVAR(AppState.FormStates(local_controller).Base.Devicename).LSBMSB, _
+                AppContext.AppContext.MainProtocolArray(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(local_controller).Base.Devicename).LSBMSB, _
                 PendingCount, _
                 HeaderHeight, _
                 GetRowCount2(), _
@@ -232,8 +232,8 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 mObjectDescriptor.Bp2Count, _
                 mObjectDescriptor.Bp1Count, _
                 IsRefreshing, _
-                AppState.NextIndex, _
-                AppState.FormStates(_currentIndex).CalibrazionePassaggio _
+                MelriZaCommonModule.NextIndex, _
+                MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio _
             )
 
             If AppContext.AppContext.GridFilterService.Grid_key_filter( _
@@ -269,7 +269,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                 DopoModificaSu_Grid_New()
             End If
-            AppState.FormStates(local_controller).selchange_proibito = False
+            MelriZaCommonModule.FormStates(local_controller).selchange_proibito = False
         End If
 
     End Sub
@@ -285,7 +285,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
     Private Sub OnGridScrolled(ByVal sender As Object, ByVal e As System.Windows.Forms.ScrollEventArgs) Handles Grid_New.Scroll
         ' A scroll only flags that a full grid refresh is needed.
-        AppState.FormStates(_currentIndex).MandatoryGridRefresh = True
+        MelriZaCommonModule.FormStates(_currentIndex).MandatoryGridRefresh = True
     End Sub
 
     Private Sub CopyGridToClipboard()
@@ -465,7 +465,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
         Dim foglio As Integer = _currentIndex
 
-        If Not AppState.FormStates(foglio).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE Then
+        If Not MelriZaCommonModule.FormStates(foglio).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE Then
             Exit Sub
         End If
 
@@ -535,7 +535,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
     Private Sub OnGraphMouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         If Not EventsHandling Then Exit Sub
 
-        AppState.FormStates(_currentIndex).LastDato_Graph = "no"
+        MelriZaCommonModule.FormStates(_currentIndex).LastDato_Graph = "no"
     End Sub
 
     Private Sub OnGraphMouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
@@ -596,10 +596,10 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
         varid = ReferenceChannel.TemporaryChannelID
 
-        If AppState.IsGridVisible And ReferenceChannel.EsitoUltimaLettura Then
+        If MelriZaCommonModule.IsGridVisible And ReferenceChannel.EsitoUltimaLettura Then
             Dato = ReferenceChannel.GetUltimoValoreNumericoLetto()
 
-            If LocalpCTX.TwoDChartType > 0 And ReferenceChannel.TemporaryChannelID = AppState.FormStates(_currentIndex).ReferenceChannelGraph.TemporaryChannelID Then
+            If LocalpCTX.TwoDChartType > 0 And ReferenceChannel.TemporaryChannelID = MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannelGraph.TemporaryChannelID Then
                 ' Chart types 1 and 2 follow the C state and type 3 follows the R state. Any other
                 ' type keeps the current 2D state but still moves the cursor. The breakpoint value
                 ' is copied only when the breakpoint index changes.
@@ -625,8 +625,8 @@ Partial Public Class Controllo_tipo_CalibrationArray
             End If
 
             ' After a good reading the "no" marker is cleared to an empty string.
-            If AppState.FormStates(_currentIndex).LastDato1_Grid = "no" Then AppState.FormStates(_currentIndex).LastDato1_Grid = ""
-            If AppState.FormStates(_currentIndex).LastDato2_Grid = "no" Then AppState.FormStates(_currentIndex).LastDato2_Grid = ""
+            If MelriZaCommonModule.FormStates(_currentIndex).LastDato1_Grid = "no" Then MelriZaCommonModule.FormStates(_currentIndex).LastDato1_Grid = ""
+            If MelriZaCommonModule.FormStates(_currentIndex).LastDato2_Grid = "no" Then MelriZaCommonModule.FormStates(_currentIndex).LastDato2_Grid = ""
 
         Else
         End If

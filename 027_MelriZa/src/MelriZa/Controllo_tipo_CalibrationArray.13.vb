@@ -70,14 +70,14 @@ Partial Public Class Controllo_tipo_CalibrationArray
         ReDim Preserve stringolone_per_stampa_tabella(UBound(stringolone_per_stampa_tabella) + 1)
         stringolone_per_stampa_tabella(UBound(stringolone_per_stampa_tabella)) = " "
 
-        With W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementValuesDataRow
+        With MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementValuesDataRow
 
             ' The bounds are inclusive, so GridArray holds GridTotRows + 1 rows and GridTotCols +
             ' 1 columns. Row 0 is the header row and column 0 the row label.
-            ReDim GridArray(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).GridTotRows, W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).GridTotCols)
+            ReDim GridArray(MelriZaCommonModule.FormStates(Me._currentIndex).GridTotRows, MelriZaCommonModule.FormStates(Me._currentIndex).GridTotCols)
 
-            For nr As Integer = 0 To W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).GridTotRows
-                For nc As Integer = 0 To W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).GridTotCols
+            For nr As Integer = 0 To MelriZaCommonModule.FormStates(Me._currentIndex).GridTotRows
+                For nc As Integer = 0 To MelriZaCommonModule.FormStates(Me._currentIndex).GridTotCols
                     GridArray(nr, nc) = Me.GetHeaderText(nr, nc)
                 Next
             Next
@@ -114,11 +114,11 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
             ' Value columns start at 1 because column 0 is the label. The first block stops at
             ' GridTotCols when the grid is narrower than a print line.
-            If colonna_a > W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).GridTotCols Then colonna_a = W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).GridTotCols
+            If colonna_a > MelriZaCommonModule.FormStates(Me._currentIndex).GridTotCols Then colonna_a = MelriZaCommonModule.FormStates(Me._currentIndex).GridTotCols
 
             'these are not byte0!!!!!
             Do
-                For k2 = 0 To W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).GridTotRows 'righe 0 based
+                For k2 = 0 To MelriZaCommonModule.FormStates(Me._currentIndex).GridTotRows 'righe 0 based
                     var0 = 0
 
                     ' Column 0 holds the row label. It starts every line of every block, so each
@@ -145,14 +145,14 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 Next
                 ' Blocks move right through colonna_da..colonna_a until the last column has been
                 ' printed. All rows are repeated in every block.
-                If colonna_a = W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).GridTotCols Then
+                If colonna_a = MelriZaCommonModule.FormStates(Me._currentIndex).GridTotCols Then
                     Exit Do
                 End If
 
                 colonna_da = colonna_a + 1
                 colonna_a = colonna_da + numero_colonne_da_stampare - 1
 
-                If colonna_a > W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).GridTotCols Then colonna_a = W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).GridTotCols
+                If colonna_a > MelriZaCommonModule.FormStates(Me._currentIndex).GridTotCols Then colonna_a = MelriZaCommonModule.FormStates(Me._currentIndex).GridTotCols
                 ' Together with the slot opened after the last row, this leaves exactly one empty
                 ' entry between blocks. The next block writes into this new last slot.
                 ReDim Preserve stringolone_per_stampa_tabella(UBound(stringolone_per_stampa_tabella) + 1)  'riga VUOTA
@@ -354,7 +354,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                                                 VarName_BP2RC1, VarName_BP2RC2, Formato_BP2, Valore_BP2RC
                                               ) Then
 
-                With W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(finestra)
+                With MelriZaCommonModule.FormStates(finestra)
 
                     ' Stays True until 390 on both outcomes of Grid_key_filter. Any new exit from
                     ' this block must clear it too.
@@ -363,7 +363,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                     Dim Tabella0Based() As Byte = {}
                     ' The full table holds only this element's bytes and the rest are zero.
                     ' finestra equals _currentIndex, so both index the same form state.
-                    Me.CreaTabella0Based(Tabella0Based, W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).Base.num_bytes_tabella)
+                    Me.CreaTabella0Based(Tabella0Based, MelriZaCommonModule.FormStates(Me._currentIndex).Base.num_bytes_tabella)
 
                     Dim infosbyte() As ModifiedByteInfo = {}
 
@@ -372,7 +372,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                     Dim perchd As Boolean = Me._dataModified
                     AppContext.AppContext.GridFilterService.InizializzaDati(
                                                                     0,
-                                                                    W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(finestra).Base,
+                                                                    MelriZaCommonModule.FormStates(finestra).Base,
                                                                     infosbyte,
                                                                     AppContext.AppContext.Connections(0).ECTCommObj,
                                                                     AppContext.AppContext.DeviceCatalog,
@@ -380,12 +380,12 @@ Partial Public Class Controllo_tipo_CalibrationArray
                                                                     Me.tipo_oggetto_descrittore,
                                                                     AppContext.AppContext.StartAddress,
                                                                     AppContext.AppContext.ProjectSettings,
-                                                                    W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName,
-                                                                    W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel,
+                                                                    MelriZaCommonModule.OperatorName,
+                                                                    MelriZaCommonModule.ThresholdLevel,
                                                                     Me.DevVar,
                                                                     Tabella0Based,
                                                                     perchd,
-                                                                    AppContext.AppContext.Connections(0).ECTCommObj.DevIDVAR(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(finestra).Base.Devicename).LSBMSB,
+                                                                    AppContext.AppContext.Connections(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(finestra).Base.Devicename).LSBMSB,
                                                                     Me.PendingCount,
                                                                     Me.HeaderHeight,
                                                                     Me.GetRowCount2(),
@@ -393,8 +393,8 @@ Partial Public Class Controllo_tipo_CalibrationArray
                                                                     Me.tipo_oggetto_descrittore.Bp2Count,
                                                                     Me.tipo_oggetto_descrittore.Bp1Count,
                                                                     Me.IsRefreshing,
-                                                                    W7kHE9rWcbWLx9JQ3mTM.AppState.NextIndex,
-                                                                    W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrazionePassaggio
+                                                                    MelriZaCommonModule.NextIndex,
+                                                                    MelriZaCommonModule.FormStates(Me._currentIndex).CalibrazionePassaggio
                                                                        )
 
                     If AppContext.AppContext.GridFilterService.Grid_key_filter(
@@ -482,7 +482,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         Dim tempMinEdit As ULong
         Dim tempMaxEdit As ULong
 
-        If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(finestra).Base.ReadOnlyFlag Then
+        If MelriZaCommonModule.FormStates(finestra).Base.ReadOnlyFlag Then
             Return False
         End If
 
@@ -527,18 +527,18 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                 End Select
 
-                scaling = W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementScalingVObject.Clone()
+                scaling = MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementScalingVObject.Clone()
 
                 ' MinEdit and MaxEdit come from the data row. They are set even when the limit
                 ' check below returns False.
-                MinEdit = CDbl(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementValuesDataRow.Item("Var_MinEdit"))
-                MaxEdit = CDbl(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementValuesDataRow.Item("Var_MaxEdit"))
+                MinEdit = CDbl(MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementValuesDataRow.Item("Var_MinEdit"))
+                MaxEdit = CDbl(MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementValuesDataRow.Item("Var_MaxEdit"))
 
 
                 ' With ThresholdLevel 2 the column read is VarNameL2.
-                VarName = CStr(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementValuesDataRow.Item("VarNameL" & CStr(W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel).Trim))
-                Formato = CStr(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementValuesDataRow.Item("Var_Format"))
-                Unit = CStr(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementValuesDataRow.Item("Var_Unit"))
+                VarName = CStr(MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementValuesDataRow.Item("VarNameL" & CStr(MelriZaCommonModule.ThresholdLevel).Trim))
+                Formato = CStr(MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementValuesDataRow.Item("Var_Format"))
+                Unit = CStr(MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementValuesDataRow.Item("Var_Unit"))
 
                 'Controllo che i limiti di ingegneri siano configurati bene
                 Call MinMaxIngCalcolato(scaling,
@@ -589,7 +589,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                 Dim scalingV2 As New ScaleConverter
 
-                scalingV2 = W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementScalingVObject.Clone()
+                scalingV2 = MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementScalingVObject.Clone()
 
                 ' One-byte values go through the Byte overload of Bintoing_X, wider ones through
                 ' UInt64.
@@ -640,9 +640,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                         If .tipondim = 1 Then
 
-                            Formato_BP1 = CStr(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementBp1DataRow.Item(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementBp1Prefix & "Format"))
-                            VarName_BP1RC1 = CStr(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementBp1DataRow.Item(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementBp1Prefix & "Label"))
-                            VarName_BP1RC2 = CStr(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementBp1DataRow.Item(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementBp1Prefix & "Label"))
+                            Formato_BP1 = CStr(MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementBp1DataRow.Item(MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementBp1Prefix & "Format"))
+                            VarName_BP1RC1 = CStr(MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementBp1DataRow.Item(MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementBp1Prefix & "Label"))
+                            VarName_BP1RC2 = CStr(MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementBp1DataRow.Item(MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementBp1Prefix & "Label"))
 
 
                             ' The size is |r12 - r11| + 1, and the grid column is j - 1 because
@@ -662,9 +662,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
                         ' data row and row headers.
                         ElseIf .tipondim = 2 Then
 
-                            Formato_BP1 = CStr(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementBp2DataRow.Item(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementBp2Prefix & "Format"))
-                            VarName_BP1RC1 = CStr(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementBp2DataRow.Item(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementBp2Prefix & "Label"))
-                            VarName_BP1RC2 = CStr(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementBp2DataRow.Item(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementBp2Prefix & "Label"))
+                            Formato_BP1 = CStr(MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementBp2DataRow.Item(MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementBp2Prefix & "Format"))
+                            VarName_BP1RC1 = CStr(MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementBp2DataRow.Item(MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementBp2Prefix & "Label"))
+                            VarName_BP1RC2 = CStr(MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementBp2DataRow.Item(MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementBp2Prefix & "Label"))
 
                             ReDim Valore_BP1RC(Math.Abs(r12 - r11))
                             For j As Integer = r11 To r12
@@ -673,9 +673,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
                             Next
 
 
-                            Formato_BP2 = CStr(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementBp1DataRow.Item(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementBp1Prefix & "Format"))
-                            VarName_BP2RC1 = CStr(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementBp1DataRow.Item(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementBp1Prefix & "Label"))
-                            VarName_BP2RC2 = CStr(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementBp1DataRow.Item(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(Me._currentIndex).CalibrationArrayElementBp1Prefix & "Label"))
+                            Formato_BP2 = CStr(MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementBp1DataRow.Item(MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementBp1Prefix & "Format"))
+                            VarName_BP2RC1 = CStr(MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementBp1DataRow.Item(MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementBp1Prefix & "Label"))
+                            VarName_BP2RC2 = CStr(MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementBp1DataRow.Item(MelriZaCommonModule.FormStates(Me._currentIndex).CalibrationArrayElementBp1Prefix & "Label"))
 
                             ReDim Valore_BP2RC(Math.Abs(r22 - r21))
                             For j As Integer = r21 To r22

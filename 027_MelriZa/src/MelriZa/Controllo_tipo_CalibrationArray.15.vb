@@ -56,10 +56,10 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
             ' Selection changes stay forbidden while the table is rebuilt. Any new exit before the
             ' reset below would leave them forbidden.
-            AppState.FormStates(_currentIndex).selchange_proibito = True
+            MelriZaCommonModule.FormStates(_currentIndex).selchange_proibito = True
 
             Dim tabellaOUT(-1) As Byte 'tabella che viene alla fine salvata nel DB
-            CreaTabella0Based(tabellaOUT, AppState.FormStates(_currentIndex).Base.num_bytes_tabella)
+            CreaTabella0Based(tabellaOUT, MelriZaCommonModule.FormStates(_currentIndex).Base.num_bytes_tabella)
             Dim vettoreModifiche(-1) As EvneZa.ModifiedByteInfo 'tabella che viene alla fine trasmessa alla centralina
             Dim BooleanaModificaPC As Boolean
 
@@ -70,7 +70,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
             ' InizializzaDati must run before Vettore_immutato and the device write, which work on
             ' the data loaded here.
-            AppContext.AppContext.GridFilterService.InizializzaDati(0, AppState.FormStates(_currentIndex).Base, vettoreModifiche, AppContext.AppContext.CommChannels(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, _descriptor, AppContext.AppContext.EditorSettings, AppContext.AppContext.ViewSettings, AppState.OperatorName, AppState.ThresholdLevel, _arrayContent, tabellaOUT, BooleanaModificaPC, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(AppState.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, Me.GetRowCount2(), Me.GetColumnCount2(), _descriptor.Bp2Count, _descriptor.Bp1Count, IsRefreshing, AppState.NextIndex, AppState.FormStates(_currentIndex).CalibrazionePassaggio)
+            AppContext.AppContext.GridFilterService.InizializzaDati(0, MelriZaCommonModule.FormStates(_currentIndex).Base, vettoreModifiche, AppContext.AppContext.CommChannels(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, _descriptor, AppContext.AppContext.EditorSettings, AppContext.AppContext.ViewSettings, MelriZaCommonModule.OperatorName, MelriZaCommonModule.ThresholdLevel, _arrayContent, tabellaOUT, BooleanaModificaPC, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, Me.GetRowCount2(), Me.GetColumnCount2(), _descriptor.Bp2Count, _descriptor.Bp1Count, IsRefreshing, MelriZaCommonModule.NextIndex, MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio)
             Dim OperazioniSuSpecificheParti As Boolean = False
 
 
@@ -100,7 +100,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                 ' Every changed address is this table start plus the byte offset, so the start
                 ' must be stored before the loop.
-                AppState.FormStates(_currentIndex).CalibrazionePassaggio.CalibrationStartAddress = AppState.FormStates(_currentIndex).Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue
+                MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio.CalibrationStartAddress = MelriZaCommonModule.FormStates(_currentIndex).Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue
 
                 ' With no changed bytes the bounds would keep their starting values, so nothing is
                 ' computed or sent in that case.
@@ -113,30 +113,30 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                         ' The same sum feeds both the minimum and the maximum test, so one byte
                         ' can update both bounds.
-                        If (IndirizzoMinimo > CType(AppState.FormStates(_currentIndex).CalibrazionePassaggio.CalibrationStartAddress + info.offset, UInt32)) Then
-                            IndirizzoMinimo = CType(AppState.FormStates(_currentIndex).CalibrazionePassaggio.CalibrationStartAddress + info.offset, UInt32)
+                        If (IndirizzoMinimo > CType(MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio.CalibrationStartAddress + info.offset, UInt32)) Then
+                            IndirizzoMinimo = CType(MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio.CalibrationStartAddress + info.offset, UInt32)
                         End If
 
-                        If (indirizzoMassimo < CType(AppState.FormStates(_currentIndex).CalibrazionePassaggio.CalibrationStartAddress + info.offset, UInt32)) Then
-                            indirizzoMassimo = CType(AppState.FormStates(_currentIndex).CalibrazionePassaggio.CalibrationStartAddress + info.offset, UInt32)
+                        If (indirizzoMassimo < CType(MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio.CalibrationStartAddress + info.offset, UInt32)) Then
+                            indirizzoMassimo = CType(MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio.CalibrationStartAddress + info.offset, UInt32)
                         End If
 
                     Next
 
-                    AppState.FormStates(_currentIndex).CalibrazionePassaggio.ChangedMemoryAreaStartAddress = IndirizzoMinimo
+                    MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio.ChangedMemoryAreaStartAddress = IndirizzoMinimo
                     ' The size is inclusive of both ends, hence the +1. Bytes in between that did
                     ' not change still fall inside the area sent.
-                    AppState.FormStates(_currentIndex).CalibrazionePassaggio.ChangedMemoryAreaSize = indirizzoMassimo - IndirizzoMinimo + 1
+                    MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio.ChangedMemoryAreaSize = indirizzoMassimo - IndirizzoMinimo + 1
 
                     ' The vector sent here is the one read back by RecuperaDatiModificati, not the
                     ' empty one passed to InizializzaDati.
-                    CalibrationMessaging.CalibrationNotifier.SendCalibrationDataToMainMenu(AppState.FormStates(_currentIndex).CalibrazionePassaggio, 1300, vettoreModifiche)
+                    CalibrationMessaging.CalibrationNotifier.SendCalibrationDataToMainMenu(MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio, 1300, vettoreModifiche)
 
                 End If
 
             End If
 
-            AppState.FormStates(_currentIndex).selchange_proibito = False
+            MelriZaCommonModule.FormStates(_currentIndex).selchange_proibito = False
 
         End If
 
@@ -238,17 +238,17 @@ Partial Public Class Controllo_tipo_CalibrationArray
                     If (Grid_Key_Filter_Edit_Data_ready(_currentIndex, -1, -1, RIGA_COLONNA_RAPIDO, RIGA_COLONNA_LENTO, CONVERTER_VALORI, VALORE_INGEGNERISTICO_RAPIDO, VALORE_INGEGNERISTICO_LENTO, NOME_VARIABILE_H_RAPIDO, NOME_VARIABILE_H_LENTO, CHIAVE_BREAKPOINT_RAPIDO, TABELLA_INDICI_BREAKPOINT_RAPIDO, TEMPO_RAPIDO, TEMPO_LENTO, NOME_VARIABILE_X_RAPIDO, NOME_VARIABILE_X_LENTO, CHIAVE_GRUPPO_RAPIDO, TABELLA_INDICI_BPGRUPPO_NUOVO_RAPIDO, NOME_VARIABILE_Y_RAPIDO, NOME_VARIABILE_Y_LENTO, CHIAVE_RIGA_RAPIDO, TABELLA_INDICI_BPRIGA_NUOVO_RAPIDO) = True) Then
 
 
-                        AppState.FormStates(_currentIndex).selchange_proibito = True
+                        MelriZaCommonModule.FormStates(_currentIndex).selchange_proibito = True
 
                         Dim tabellaOUT(-1) As Byte 'tabella che viene alla fine salvata nel DB
-                        CreaTabella0Based(tabellaOUT, AppState.FormStates(_currentIndex).Base.num_bytes_tabella)
+                        CreaTabella0Based(tabellaOUT, MelriZaCommonModule.FormStates(_currentIndex).Base.num_bytes_tabella)
                         Dim vettoreModifiche(-1) As EvneZa.ModifiedByteInfo 'tabella che viene alla fine trasmessa alla centralina
                         Dim BooleanaModificaPC As Boolean
 
                         BooleanaModificaPC = _dataModified
 
 
-                        AppContext.AppContext.GridFilterService.InizializzaDati(0, AppState.FormStates(_currentIndex).Base, vettoreModifiche, AppContext.AppContext.CommChannels(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, _descriptor, AppContext.AppContext.EditorSettings, AppContext.AppContext.ViewSettings, AppState.OperatorName, AppState.ThresholdLevel, _arrayContent, tabellaOUT, BooleanaModificaPC, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(AppState.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, Me.GetRowCount2(), Me.GetColumnCount2(), _descriptor.Bp2Count, _descriptor.Bp1Count, IsRefreshing, AppState.NextIndex, AppState.FormStates(_currentIndex).CalibrazionePassaggio)
+                        AppContext.AppContext.GridFilterService.InizializzaDati(0, MelriZaCommonModule.FormStates(_currentIndex).Base, vettoreModifiche, AppContext.AppContext.CommChannels(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, _descriptor, AppContext.AppContext.EditorSettings, AppContext.AppContext.ViewSettings, MelriZaCommonModule.OperatorName, MelriZaCommonModule.ThresholdLevel, _arrayContent, tabellaOUT, BooleanaModificaPC, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, Me.GetRowCount2(), Me.GetColumnCount2(), _descriptor.Bp2Count, _descriptor.Bp1Count, IsRefreshing, MelriZaCommonModule.NextIndex, MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio)
 
 
                         ' Data are read back and DopoModificaSu_Grid_New runs only when the filter
@@ -268,7 +268,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                         End If
 
                         ' Cleared whether or not the filter applied an edit.
-                        AppState.FormStates(_currentIndex).selchange_proibito = False
+                        MelriZaCommonModule.FormStates(_currentIndex).selchange_proibito = False
 
                     End If
 
@@ -297,7 +297,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         End Select
 
         ' Keys are ignored until the editor has fully loaded.
-        If (AppState.FormStates(index).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = False) Then Exit Sub
+        If (MelriZaCommonModule.FormStates(index).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = False) Then Exit Sub
         Call Form_Editor_KeyDown(e, e.KeyCode, numerotastoSH)
 
     End Sub
@@ -330,7 +330,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
         ' Checked first because a negative index cannot be used on FormStates.
         If (_currentIndex < 0) Then Exit Sub
-        If (AppState.FormStates(_currentIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = False) Then Exit Sub
+        If (MelriZaCommonModule.FormStates(_currentIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = False) Then Exit Sub
 
         EditOptions.Refresh()
 
@@ -374,7 +374,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
     Sub ValidateAbsIncDI()
         'Verifico che il controllo sia caricato
         If (_currentIndex < 0) Then Exit Sub
-        If (AppState.FormStates(_currentIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = False) Then Exit Sub
+        If (MelriZaCommonModule.FormStates(_currentIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = False) Then Exit Sub
 
         Dim Valid As Double, l As ULong
         Dim INDICE As Integer = _currentIndex
@@ -389,7 +389,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         Valid = AbsIncDI.Value
 
         Dim CONVERTER_di_decodifica_in_ingegneristico As New ScaleConverter
-        CONVERTER_di_decodifica_in_ingegneristico = AppState.FormStates(_currentIndex).CalibrationArrayElementScalingVObject.Clone()
+        CONVERTER_di_decodifica_in_ingegneristico = MelriZaCommonModule.FormStates(_currentIndex).CalibrationArrayElementScalingVObject.Clone()
         With _descriptor
             ' Converting to binary and back snaps the typed value to what BytesSingolaVar bytes
             ' with this sign can hold. The control then shows exactly the value that will go to
@@ -416,7 +416,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
     Sub ValidateAbsShiftincDI()
         'Verifico che il controllo sia caricato
         If (_currentIndex < 0) Then Exit Sub
-        If (AppState.FormStates(_currentIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = False) Then Exit Sub
+        If (MelriZaCommonModule.FormStates(_currentIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = False) Then Exit Sub
 
         Dim Valid As Double, l As ULong
 
@@ -432,7 +432,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         Valid = AbsShiftIncDI.Value
 
         Dim CONVERTER_di_decodifica_in_ingegneristico As New ScaleConverter
-        CONVERTER_di_decodifica_in_ingegneristico = AppState.FormStates(_currentIndex).CalibrationArrayElementScalingVObject.Clone()
+        CONVERTER_di_decodifica_in_ingegneristico = MelriZaCommonModule.FormStates(_currentIndex).CalibrationArrayElementScalingVObject.Clone()
         With _descriptor
             l = CONVERTER_di_decodifica_in_ingegneristico.Ingtobin_X(Valid, .BytesSingolaVar, .Signed, False)
             Valid = CONVERTER_di_decodifica_in_ingegneristico.Bintoing_X(l, .BytesSingolaVar, .Signed)
@@ -445,7 +445,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
     Private Sub OnAbsCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If (_currentIndex < 0) Then Exit Sub
-        If (AppState.FormStates(_currentIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = False) Then Exit Sub
+        If (MelriZaCommonModule.FormStates(_currentIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = False) Then Exit Sub
         Dim INDICE As Integer = _currentIndex
         ' The two boxes are kept as opposites; the handler below does the reverse.
         PercCheckBox.Checked = Not (AbsCheckBox.Checked)
@@ -454,7 +454,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
     Private Sub OnPercCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If (_currentIndex < 0) Then Exit Sub
-        If (AppState.FormStates(_currentIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = False) Then Exit Sub
+        If (MelriZaCommonModule.FormStates(_currentIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = False) Then Exit Sub
         Dim INDICE As Integer = _currentIndex
         AbsCheckBox.Checked = Not (PercCheckBox.Checked)
 
@@ -471,7 +471,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
     Sub ValidatePercDI()
         'Verifico che il controllo sia caricato
         If (_currentIndex < 0) Then Exit Sub
-        If (AppState.FormStates(_currentIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = False) Then Exit Sub
+        If (MelriZaCommonModule.FormStates(_currentIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = False) Then Exit Sub
 
         Dim Valid As Double 'dichiarazione di variabile valida in double
         Dim l As Long 'dichiarazione di un intero chiamato l
@@ -499,7 +499,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
     Sub ValidatePercShiftDI()
         'Verifico che il controllo sia caricato
         If (_currentIndex < 0) Then Exit Sub
-        If (AppState.FormStates(_currentIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = False) Then Exit Sub
+        If (MelriZaCommonModule.FormStates(_currentIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = False) Then Exit Sub
 
         Dim Valid As Double
         Dim l As Long

@@ -55,9 +55,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
                     Dim tmpmin As Double
                     Dim tmpmax As Double
                     tmpscala = New GallaNor.ScaleConverter
-                    tmpscala = W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(_currentIndex).CalibrationArrayElementScalingVObject.Clone
+                    tmpscala = MelriZaCommonModule.FormStates(_currentIndex).CalibrationArrayElementScalingVObject.Clone
 
-                    appofmt = W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(_currentIndex).CalibrationArrayElementValuesDataRow("Var_Format")
+                    appofmt = MelriZaCommonModule.FormStates(_currentIndex).CalibrationArrayElementValuesDataRow("Var_Format")
 
                     'calcolo il max e min della scala da applicare
                     min_ = Double.MaxValue
@@ -76,9 +76,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
                     End If
 
 
-                    For Row = 1 To W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(_currentIndex).GridTotRows
+                    For Row = 1 To MelriZaCommonModule.FormStates(_currentIndex).GridTotRows
 
-                        For Col = 1 To W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(_currentIndex).GridTotCols
+                        For Col = 1 To MelriZaCommonModule.FormStates(_currentIndex).GridTotCols
 
                             curgridval = CDbl(ParseCellValue(GetHeaderText(Row, Col)))
                             maxval_limite = max_
@@ -186,9 +186,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
             Dim tmp_limitsverifica As TalvaLor.ECTLimitsClass
             ' Only the first communication device is used.
-            tmp_limitsverifica = New TalvaLor.ECTLimitsClass(AppContext.AppContext.CommDevices(0).ECTCommObj, AppContext.AppContext.CommPortEnable, AppContext.AppContext.NoDBConn, AppContext.AppContext.MainFmt, AppContext.AppContext.MainExc, W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName)
+            tmp_limitsverifica = New TalvaLor.ECTLimitsClass(AppContext.AppContext.CommDevices(0).ECTCommObj, AppContext.AppContext.CommPortEnable, AppContext.AppContext.NoDBConn, AppContext.AppContext.MainFmt, AppContext.AppContext.MainExc, MelriZaCommonModule.OperatorName)
 
-            If tmp_limitsverifica.Leggi_limiti_on_line(CType(AppContext.AppContext.FORM_CALIBRATION_READ, Form).Text, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), ownerform, AppContext.AppContext.NoDBConn, AppContext.AppContext.SystemSN, contro.DbMisCompleto_get(), W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(_currentIndex).Base.Descriptor.Trim(), W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(_currentIndex).Base.DescriptorCategory, _calibrationValues) Then
+            If tmp_limitsverifica.Leggi_limiti_on_line(CType(AppContext.AppContext.FORM_CALIBRATION_READ, Form).Text, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), ownerform, AppContext.AppContext.NoDBConn, AppContext.AppContext.SystemSN, contro.DbMisCompleto_get(), MelriZaCommonModule.FormStates(_currentIndex).Base.Descriptor.Trim(), MelriZaCommonModule.FormStates(_currentIndex).Base.DescriptorCategory, _calibrationValues) Then
 
                 'attenzione possono essere presenti limiti dovuti a scambio di dra fater, per cui coi limiti che si leggono qui potrebbero esserci delle differenze con 
                 'quelli letti in precedenza al momento del caricamento iniziale

@@ -110,12 +110,12 @@ Namespace MelriZa
             End If
         End If
         mycentralina.TwoDChartType = ChartType.PlotCurve
-        If (AppState.FormStates(_currentIndex).ReferenceChannel_BP1 IsNot Nothing) Then
+        If (MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannel_BP1 IsNot Nothing) Then
             ' The new channel is replaced at once by the BP1 clone; this runs only when
             ' ReferenceChannel_BP1 exists.
-            AppState.FormStates(_currentIndex).ReferenceChannelGraph = New OnTheFlyChannel(Global.AppContext.AppContext.Commesse(0).ECTCommObj)
-            AppState.FormStates(_currentIndex).ReferenceChannelGraph =
-                AppState.FormStates(_currentIndex).ReferenceChannel_BP1.Clone
+            MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannelGraph = New OnTheFlyChannel(Global.AppContext.AppContext.Commesse(0).ECTCommObj)
+            MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannelGraph =
+                MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannel_BP1.Clone
         End If
 
         ' Clicking the curve button while any 2D chart is visible hides it and resets the type to
@@ -190,10 +190,10 @@ Namespace MelriZa
 
             ' The histogram takes its reference from BP1 and the multi-axis chart from BP2. With
             ' VirtualBP set, the existing ReferenceChannelGraph is kept.
-            If AppState.FormStates(_currentIndex).VirtualBP = False Then
-                AppState.FormStates(_currentIndex).ReferenceChannelGraph = New OnTheFlyChannel(Global.AppContext.AppContext.Commesse(0).ECTCommObj)
-                AppState.FormStates(_currentIndex).ReferenceChannelGraph =
-                    AppState.FormStates(_currentIndex).ReferenceChannel_BP1.Clone
+            If MelriZaCommonModule.FormStates(_currentIndex).VirtualBP = False Then
+                MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannelGraph = New OnTheFlyChannel(Global.AppContext.AppContext.Commesse(0).ECTCommObj)
+                MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannelGraph =
+                    MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannel_BP1.Clone
             End If
             Set2dChartVisible(True)
             MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON11"))
@@ -263,10 +263,10 @@ Namespace MelriZa
 
         If Not Is2dChartVisible() Or mycentralina.TwoDChartType <> ChartType.PlotMultiAxis Then
             mycentralina.TwoDChartType = ChartType.PlotMultiAxis
-            If AppState.FormStates(_currentIndex).VirtualBP = False Then
-                AppState.FormStates(_currentIndex).ReferenceChannelGraph = New OnTheFlyChannel(Global.AppContext.AppContext.Commesse(0).ECTCommObj)
-                AppState.FormStates(_currentIndex).ReferenceChannelGraph =
-                    AppState.FormStates(_currentIndex).ReferenceChannel_BP2.Clone
+            If MelriZaCommonModule.FormStates(_currentIndex).VirtualBP = False Then
+                MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannelGraph = New OnTheFlyChannel(Global.AppContext.AppContext.Commesse(0).ECTCommObj)
+                MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannelGraph =
+                    MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannel_BP2.Clone
             End If
             Set2dChartVisible(True)
             MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON11"))
@@ -396,15 +396,15 @@ Namespace MelriZa
 
                 ' Zero marks "no found cell", which ripristina_colore_ex_breakpoint_attivo_in_Grid
                 ' skips.
-                AppState.FormStates(_currentIndex).Lastr_trovato = 0
-                AppState.FormStates(_currentIndex).Lastc_trovato = 0
+                MelriZaCommonModule.FormStates(_currentIndex).Lastr_trovato = 0
+                MelriZaCommonModule.FormStates(_currentIndex).Lastc_trovato = 0
 
                 SetGridVisible(False)
             Else
                 MenuItemChecks.CheckItem(ToolStripVettore.Items("BUTTON10"))
                 SetGridVisible(True)
                 ' A reshown grid may hold stale values, so the next refresh must rebuild it.
-                AppState.FormStates(_currentIndex).MandatoryGridRefresh = True
+                MelriZaCommonModule.FormStates(_currentIndex).MandatoryGridRefresh = True
             End If
         End If
     End Sub
@@ -426,16 +426,16 @@ Namespace MelriZa
 
         ' Range edits need a writable, unfrozen table while the timer interval equals
         ' OperationMode.Connected.
-        rangeModify = AppState.FormStates(_currentIndex).Base.ReadOnlyFlag = False And
-                      AppState.FormStates(_currentIndex).Frozen = False And
-                      AppState.TimerIntervalMs = OperationMode.Connected
+        rangeModify = MelriZaCommonModule.FormStates(_currentIndex).Base.ReadOnlyFlag = False And
+                      MelriZaCommonModule.FormStates(_currentIndex).Frozen = False And
+                      MelriZaCommonModule.TimerIntervalMs = OperationMode.Connected
 
         SetToolbarItemVisibility(Me.ToolStripVettore.Items("BUTTON08"), rangeModify)
 
         SetToolbarItemVisibility(Me.ToolStripVettore.Items("BUTTON09"),
-                                    AppState.FormStates(_currentIndex).Base.ReadOnlyFlag = False And
-                                    AppState.FormStates(_currentIndex).Frozen = False And
-                                    AppState.TimerIntervalMs = OperationMode.Connected)
+                                    MelriZaCommonModule.FormStates(_currentIndex).Base.ReadOnlyFlag = False And
+                                    MelriZaCommonModule.FormStates(_currentIndex).Frozen = False And
+                                    MelriZaCommonModule.TimerIntervalMs = OperationMode.Connected)
 
         ' Cell (0,0,0) of Vettore_colori holds the header colour: the values colour when the table
         ' is unchanged, the modified colour otherwise. partialModify repaints the header only when
@@ -455,8 +455,8 @@ Namespace MelriZa
                 m_MdgVettoreCorrente.Vettore_colori(0, 0, 0) = ECTConst.COLORE_MODIFICHE_G
                 partialModify = True
             End If
-            SetToolbarItemEnable(Me.ToolStripVettore.Items("BUTTON08"), AppState.TimerIntervalMs = OperationMode.Connected)
-            SetToolbarItemEnable(Me.ToolStripVettore.Items("BUTTON09"), AppState.TimerIntervalMs = OperationMode.Connected)
+            SetToolbarItemEnable(Me.ToolStripVettore.Items("BUTTON08"), MelriZaCommonModule.TimerIntervalMs = OperationMode.Connected)
+            SetToolbarItemEnable(Me.ToolStripVettore.Items("BUTTON09"), MelriZaCommonModule.TimerIntervalMs = OperationMode.Connected)
 
         End If
 
@@ -471,10 +471,10 @@ Namespace MelriZa
         ' BUTTON24 is shown and enabled only while the mouse is captured in connected mode.
         SetToolbarItemVisibility(Me.ToolStripVettore.Items("BUTTON24"),
                                   IsMouseCaptured _
-                                  And AppState.TimerIntervalMs = OperationMode.Connected)
+                                  And MelriZaCommonModule.TimerIntervalMs = OperationMode.Connected)
         SetToolbarItemEnable(Me.ToolStripVettore.Items("BUTTON24"),
                                 IsMouseCaptured _
-                                And AppState.TimerIntervalMs = OperationMode.Connected)
+                                And MelriZaCommonModule.TimerIntervalMs = OperationMode.Connected)
 
 
         If partialModify Then
@@ -488,14 +488,14 @@ Namespace MelriZa
         If IsGridVisible() Then
             ' Found-cell indexes are 1-based and 0 means none, so both must lie within the current
             ' row and column counts before any colour is restored.
-            If (AppState.FormStates(_currentIndex).Lastr_trovato > 0 And AppState.FormStates(_currentIndex).Lastr_trovato <= GetRowCount() _
-             And (AppState.FormStates(_currentIndex).Lastc_trovato > 0 And AppState.FormStates(_currentIndex).Lastc_trovato <= GetColumnCount())) Then
+            If (MelriZaCommonModule.FormStates(_currentIndex).Lastr_trovato > 0 And MelriZaCommonModule.FormStates(_currentIndex).Lastr_trovato <= GetRowCount() _
+             And (MelriZaCommonModule.FormStates(_currentIndex).Lastc_trovato > 0 And MelriZaCommonModule.FormStates(_currentIndex).Lastc_trovato <= GetColumnCount())) Then
 
                 ' QBColor(0) is black, restoring the default text colour. The back colour comes
                 ' from the per-cell entry in Vettore_colori.
-                SetHeaderForeColor(Grid_New, AppState.FormStates(_currentIndex).Lastr_trovato, AppState.FormStates(_currentIndex).Lastc_trovato, FormAndControlModule.GetNETColorFromInt(QBColor(0)))
-                SetHeaderBackColor(Grid_New, AppState.FormStates(_currentIndex).Lastr_trovato, AppState.FormStates(_currentIndex).Lastc_trovato, m_MdgVettoreCorrente.Vettore_colori(0,
-                                     AppState.FormStates(_currentIndex).Lastr_trovato, AppState.FormStates(_currentIndex).Lastc_trovato))
+                SetHeaderForeColor(Grid_New, MelriZaCommonModule.FormStates(_currentIndex).Lastr_trovato, MelriZaCommonModule.FormStates(_currentIndex).Lastc_trovato, FormAndControlModule.GetNETColorFromInt(QBColor(0)))
+                SetHeaderBackColor(Grid_New, MelriZaCommonModule.FormStates(_currentIndex).Lastr_trovato, MelriZaCommonModule.FormStates(_currentIndex).Lastc_trovato, m_MdgVettoreCorrente.Vettore_colori(0,
+                                     MelriZaCommonModule.FormStates(_currentIndex).Lastr_trovato, MelriZaCommonModule.FormStates(_currentIndex).Lastc_trovato))
             End If
         End If
     End Sub

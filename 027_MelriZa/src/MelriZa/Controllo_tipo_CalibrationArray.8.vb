@@ -51,15 +51,15 @@ Partial Public Class Controllo_tipo_CalibrationArray
         Dim ScaleConverter1 As GallaNor.ScaleConverter = New GallaNor.ScaleConverter()
 
         If Riga = 0 Then
-            ScaleConverter1 = CType(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.FormStates(_currentIndex).CalibrationArrayElementScaling1Object.Clone(), ScaleConverter)
-            ElementValuesDataRow = W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.FormStates(_currentIndex).CalibrationArrayElementBp1DataRow
+            ScaleConverter1 = CType(MelriZaCommonModule.FormStates(_currentIndex).CalibrationArrayElementScaling1Object.Clone(), ScaleConverter)
+            ElementValuesDataRow = MelriZaCommonModule.FormStates(_currentIndex).CalibrationArrayElementBp1DataRow
 
         ElseIf Colonna = 0 Then
-            ScaleConverter1 = CType(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.FormStates(_currentIndex).CalibrationArrayElementScaling2Object.Clone(), ScaleConverter)
-            ElementValuesDataRow = W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.FormStates(_currentIndex).CalibrationArrayElementBp2DataRow
+            ScaleConverter1 = CType(MelriZaCommonModule.FormStates(_currentIndex).CalibrationArrayElementScaling2Object.Clone(), ScaleConverter)
+            ElementValuesDataRow = MelriZaCommonModule.FormStates(_currentIndex).CalibrationArrayElementBp2DataRow
         Else
-            ScaleConverter1 = CType(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.FormStates(_currentIndex).CalibrationArrayElementScalingVObject.Clone(), ScaleConverter)
-            ElementValuesDataRow = W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.FormStates(_currentIndex).CalibrationArrayElementValuesDataRow
+            ScaleConverter1 = CType(MelriZaCommonModule.FormStates(_currentIndex).CalibrationArrayElementScalingVObject.Clone(), ScaleConverter)
+            ElementValuesDataRow = MelriZaCommonModule.FormStates(_currentIndex).CalibrationArrayElementValuesDataRow
         End If
 
         With ElementValuesDataRow
@@ -125,7 +125,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         End If
 
         ' This is set on every call, even when refresh is False.
-        W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.FormStates(_currentIndex).MandatoryGridRefresh = True
+        MelriZaCommonModule.FormStates(_currentIndex).MandatoryGridRefresh = True
     End Sub
 
     Private Function GetHeaderText(ByVal myRow As Integer, ByVal myColumn As Integer) As String

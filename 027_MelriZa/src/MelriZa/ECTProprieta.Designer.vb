@@ -130,7 +130,7 @@ Namespace MelriZa
     End Sub
 
     Public Sub RegolaVisibilityCampiCustomInBaseAPropertyAlignToDB()
-      If SharedState.ItemControllers(CalibrationTools.GetActiveWindowIndex()).GetTipoIndicatore() = 1 Then
+      If MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).GetTipoIndicatore() = 1 Then
         Me._mainGrid.Rows(10).Visible = Not FormController.ActiveControl.AlignToDB
         Me._mainGrid.Rows(8).Visible = (Not FormController.ActiveControl.AlignToDB) And (FormController.ActiveControl.CustomFormat <> "T")
       Else
@@ -180,7 +180,7 @@ Namespace MenuHelpers
     Public Function ResolveMenuItem(ByVal wizard_MenuDefinition_str As String, ByVal parametri_str As String) As String
       Dim OutMenuItem_str As String = ""
       Dim menuDefinition_str As String = ""
-      menuDefinition_str = "L" & Trim(Str(SharedState.ThresholdLevel))
+      menuDefinition_str = "L" & Trim(Str(MelriZaCommonModule.ThresholdLevel))
       OutMenuItem_str = CalneZa.EvneZa.GetMenuItem(gLW5RSrSGkRMrniuSOLR.AppContext.wizard_MenuxmlFILE, wizard_MenuDefinition_str, menuDefinition_str, parametri_str, "", Nothing, False)
       Return OutMenuItem_str
     End Function

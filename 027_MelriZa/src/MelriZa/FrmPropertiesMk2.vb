@@ -24,7 +24,7 @@ Partial Public Class frmProperties
     Private Sub HandleFormLoad(b As Object, e As EventArgs)
         Dim fsize As Single
         Dim controllo As System.Type
-        fsize = GetCustomFontSize(GlobalFlags.ZoomFactor)
+        fsize = GetCustomFontSize(MelriZaCommonModule.ZoomFactor)
         Dim Col As Windows.Forms.Control
         Dim ColForm As New ControlsCollection(Me)
         For Each Col In ColForm.Controls
@@ -51,7 +51,7 @@ Partial Public Class frmProperties
         If FormController.ActiveControl IsNot Nothing Then
             ' The custom title is used only when the controller status is 1; otherwise the title
             ' is just the key and address followed by ":  ".
-            If GlobalFlags.ItemControllers(FormController.ActiveControl.windowindex).GetStatusEnabled() = 1 Then
+            If MelriZaCommonModule.ItemControllers(FormController.ActiveControl.windowindex).GetStatusEnabled() = 1 Then
 
                 title = FormController.ActiveControl.CustomTitle
             End If
@@ -61,12 +61,12 @@ Partial Public Class frmProperties
 
 
         Dim frmtitle As String = ""
-        If GlobalFlags.ItemControllers IsNot Nothing Then
+        If MelriZaCommonModule.ItemControllers IsNot Nothing Then
             If Not (CalibrationTools.GetActiveWindowIndex() < 0) Then
                 ' If the index is past the end of nomeapparato, frmtitle stays empty and the
                 ' window text is cleared below.
-                If GlobalFlags.nomeapparato.Length > CalibrationTools.GetActiveWindowIndex() Then
-                    frmtitle = GlobalFlags.ItemControllers(CalibrationTools.GetActiveWindowIndex()).GetKeyAndNonModbusAddress() & ":  " & title
+                If MelriZaCommonModule.nomeapparato.Length > CalibrationTools.GetActiveWindowIndex() Then
+                    frmtitle = MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).GetKeyAndNonModbusAddress() & ":  " & title
                 End If
 
             Else
@@ -139,7 +139,7 @@ Partial Public Class frmProperties
     Public Sub VerificaAttivazioneCampiLedInBaseAtipoDiconfronto(ByVal cc As CtrlWinClass)
         ' A new bold font at the zoom size is created on each call and applied to the rows being
         ' enabled.
-        Dim newfont As New Font(DefaultFont.Name, GetCustomFontSize(GlobalFlags.ZoomFactor), FontStyle.Bold)
+        Dim newfont As New Font(DefaultFont.Name, GetCustomFontSize(MelriZaCommonModule.ZoomFactor), FontStyle.Bold)
         Dim Comparison As String
         Dim findex As Byte
         Select Case cc.CustomFormat
@@ -304,8 +304,8 @@ Partial Public Class frmProperties
 
         Dim ss_tp As Controllo_tipo_potenziometro
         Dim t As Boolean
-        ss_tp = GlobalFlags.ItemControllers(cIndex).FindPotentiometerControl(controLocale.MyKeyInCollection, t)
-        GlobalFlags.ItemControllers(controLocale.windowindex).ResetCalibrationTables()
+        ss_tp = MelriZaCommonModule.ItemControllers(cIndex).FindPotentiometerControl(controLocale.MyKeyInCollection, t)
+        MelriZaCommonModule.ItemControllers(controLocale.windowindex).ResetCalibrationTables()
         ' The loaded flag is cleared after the reset and before the reload, so a True left from an
         ' earlier load cannot carry over into this one.
         ss_tp.tabellaCollegatacaricataCorrettamente = False
@@ -569,7 +569,7 @@ Partial Public Class frmProperties
     Private Sub LocalizeForm_NewHSP(b As Object, e As EventArgs)
         ' VB And and Or do not short-circuit, so RecoverFromCentralUnitOffline runs on every call,
         ' even when no form is pending or polling is already on.
-        If GlobalFlags.IsFormPending And (GlobalFlags.ContinuousPolling Or GlobalFlags.IsImporting Or ActiveWindowProvider.RecoverFromCentralUnitOffline() = 0) Then
+        If MelriZaCommonModule.IsFormPending And (MelriZaCommonModule.ContinuousPolling Or MelriZaCommonModule.IsImporting Or ActiveWindowProvider.RecoverFromCentralUnitOffline() = 0) Then
             FormController.HideForm(True)
         End If
         SetFormTitleBasedOnSelectedControlSituation()

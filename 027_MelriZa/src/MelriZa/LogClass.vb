@@ -914,15 +914,15 @@ Public Class LogClass
             ' others misaligns columns. Windows must be loaded and log-enabled, and snapshots
             ' ignore LogEnable. Strip-chart windows are logged only in FIXEDAREA and snapshot
             ' modes; other windows are logged in every mode except FIXEDAREA.
-            If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(iiLogChan).Loaded And (W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(iiLogChan).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
-                If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(iiLogChan).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(iiLogChan).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
+            If MelriZaCommonModule.FormStates(iiLogChan).Loaded And (MelriZaCommonModule.FormStates(iiLogChan).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
+                If MelriZaCommonModule.ItemControllers(iiLogChan).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not MelriZaCommonModule.ItemControllers(iiLogChan).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
                     App.DeviceStatus.CalibrationTools.RenumberControlsOrder(iiLogChan)
-                    If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(iiLogChan).QuantitaOggettiFinestra > 0 Then
+                    If MelriZaCommonModule.FormStates(iiLogChan).QuantitaOggettiFinestra > 0 Then
                         If App.DeviceStatus.CalibrationTools.CountActiveUpdatableControls(iiLogChan) > 0 Then
                             ETLLogPrintLine(ModuloLog_FileNumber, " " & separatore)
                             MyLOGSESSION.Sessione_Intestazione = MyLOGSESSION.Sessione_Intestazione & separatore & vbCrLf
-                            ETLLogPrintLine(ModuloLog_FileNumber, " " & Trim(W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(iiLogChan).DatabaseName) & vbCrLf)
-                            MyLOGSESSION.Sessione_Intestazione = MyLOGSESSION.Sessione_Intestazione & W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(iiLogChan).DatabaseName & vbCrLf & vbCrLf
+                            ETLLogPrintLine(ModuloLog_FileNumber, " " & Trim(MelriZaCommonModule.FormStates(iiLogChan).DatabaseName) & vbCrLf)
+                            MyLOGSESSION.Sessione_Intestazione = MyLOGSESSION.Sessione_Intestazione & MelriZaCommonModule.FormStates(iiLogChan).DatabaseName & vbCrLf & vbCrLf
                             App.DeviceStatus.CalibrationTools.BuildReportLines(iiLogChan)
                             For iic As Integer = 1 To UBound(App.DeviceStatus.CalibrationTools.ExcludedTitles)
                                 ETLLogPrintLine(ModuloLog_FileNumber, " " & Trim(App.DeviceStatus.CalibrationTools.ExcludedTitles(iic)))
@@ -1182,8 +1182,8 @@ Public Class LogClass
         ' stampa_scale added, which walks the same windows and columns in the same order.
         CHprjVAr_actual_num = -1
         For finestra = primafinestra To ultimafinestra
-            If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(finestra).Loaded And (W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(finestra).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
-                If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(finestra).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(finestra).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
+            If MelriZaCommonModule.FormStates(finestra).Loaded And (MelriZaCommonModule.FormStates(finestra).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
+                If MelriZaCommonModule.ItemControllers(finestra).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not MelriZaCommonModule.ItemControllers(finestra).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
 
                     'valutazione colonne differenziate ColonneDifferentiGrafici
                     For cp = 1 To UBound(ColonneDifferentiGrafici)
@@ -1355,8 +1355,8 @@ Public Class LogClass
     ''' </summary>
     Private Function AnyLoggedChannelRead(primafinestra As Integer, ultimafinestra As Integer) As Boolean
         For finestra As Integer = primafinestra To ultimafinestra
-            If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(finestra).Loaded And (W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(finestra).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
-                If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(finestra).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(finestra).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
+            If MelriZaCommonModule.FormStates(finestra).Loaded And (MelriZaCommonModule.FormStates(finestra).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
+                If MelriZaCommonModule.ItemControllers(finestra).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not MelriZaCommonModule.ItemControllers(finestra).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
                     For cp As Integer = 1 To UBound(ColonneDifferentiGrafici)
                         Dim idControllo As Integer = ColonneDifferentiGrafici(cp, 1)
                         Dim finestraColonna As Integer = ColonneDifferentiGrafici(cp, 2)
@@ -1543,8 +1543,8 @@ Public Class LogClass
 
         Dim payload10 As Boolean
         For finestra = primafinestra To ultimafinestra
-            If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(finestra).Loaded And (W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(finestra).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
-                If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(finestra).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(finestra).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
+            If MelriZaCommonModule.FormStates(finestra).Loaded And (MelriZaCommonModule.FormStates(finestra).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
+                If MelriZaCommonModule.ItemControllers(finestra).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not MelriZaCommonModule.ItemControllers(finestra).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
                     For indiceColonna = 1 To UBound(ColonneDifferentiGrafici, 1)
                         idControllo = ColonneDifferentiGrafici(indiceColonna, 1)
                         finestraColonna = ColonneDifferentiGrafici(indiceColonna, 2)
@@ -1617,14 +1617,14 @@ Public Class LogClass
         Dim conteggioControlli As Integer
         Dim riga As DataRow
         For finestra = primafinestra To ultimafinestra
-            If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(finestra).Loaded And (W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(finestra).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
-                If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(finestra).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(finestra).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
+            If MelriZaCommonModule.FormStates(finestra).Loaded And (MelriZaCommonModule.FormStates(finestra).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
+                If MelriZaCommonModule.ItemControllers(finestra).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not MelriZaCommonModule.ItemControllers(finestra).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
                     For indiceColonna = 1 To UBound(ColonneDifferentiGrafici, 1)
                         idControllo = ColonneDifferentiGrafici(indiceColonna, 1)
                         finestraColonna = ColonneDifferentiGrafici(indiceColonna, 2)
                         If finestraColonna = finestra Then
                             Dim cx As CtrlWinClass = App.DeviceStatus.CalibrationTools.FindControlById(finestraColonna, idControllo, payload10)
-                            If cx.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.IsGridVisible) = 0 Then ritorno = False
+                            If cx.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = 0 Then ritorno = False
                             Dim minimo As Double = cx.DtbLimMinimum_ING_scaled
                             Dim massimo As Double = cx.DtbLimMaximum_ING_scaled
                             ' Snapshots use the chart limits instead of the database limits.
@@ -1701,10 +1701,10 @@ Public Class LogClass
                                         Case Else
                                             scala = New ScaleConverter
                                             tipoScala = "N"
-                                            MinMaxIngCalcolato(scala, cx.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.IsGridVisible), 0, IsSigned(cx.CustomConversionANDType), IsFloat(cx.DtbELFVarType), minimo, massimo, 0, 0)
+                                            MinMaxIngCalcolato(scala, cx.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), 0, IsSigned(cx.CustomConversionANDType), IsFloat(cx.DtbELFVarType), minimo, massimo, 0, 0)
                                     End Select
-                                    dimensione = cx.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.IsGridVisible)
-                                    dimensioneStr = CStr(cx.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.IsGridVisible))
+                                    dimensione = cx.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)
+                                    dimensioneStr = CStr(cx.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible))
                                     valoreSigned = IsSigned(cx.CustomConversionANDType)
                                     If cx.UMisEn <> 0 Then
                                         Dim testoAusiliario As String = cx.CustomAuxiliaryText
@@ -1813,8 +1813,8 @@ Public Class LogClass
         Dim payload10 As Boolean
         Dim conteggioControlli As Integer
         For finestra = primafinestra To ultimafinestra
-            If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(finestra).Loaded And (W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(finestra).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
-                If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(finestra).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(finestra).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
+            If MelriZaCommonModule.FormStates(finestra).Loaded And (MelriZaCommonModule.FormStates(finestra).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
+                If MelriZaCommonModule.ItemControllers(finestra).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not MelriZaCommonModule.ItemControllers(finestra).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
                     For indiceColonna = 1 To UBound(ColonneDifferentiGrafici, 1)
                         idControllo = ColonneDifferentiGrafici(indiceColonna, 1)
                         finestraColonna = ColonneDifferentiGrafici(indiceColonna, 2)
@@ -1847,7 +1847,7 @@ Public Class LogClass
                                     Case Else
                                         scala = New ScaleConverter
                                         tipoScala = "N"
-                                        MinMaxIngCalcolato(scala, cx.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.IsGridVisible), 0, IsSigned(cx.CustomConversionANDType), IsFloat(cx.DtbELFVarType), minimo, massimo, 0, 0)
+                                        MinMaxIngCalcolato(scala, cx.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), 0, IsSigned(cx.CustomConversionANDType), IsFloat(cx.DtbELFVarType), minimo, massimo, 0, 0)
                                 End Select
                                 Try
                                     MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).Channels.Rows(indiceColonna - 1)("Minimum") = minimo

@@ -395,7 +395,7 @@ Partial Public Class frmLog
 
         ' Logging starts only after every key above is saved and the mode's trigger state is
         ' prepared. The per-mode slots below are filled after this call returns.
-        _currentLog.Gestione_Log_Start(fsl, 0, UBound(W7kHE9rWcbWLx9JQ3mTM.SharedState.FormStates))
+        _currentLog.Gestione_Log_Start(fsl, 0, UBound(MelriZaCommonModule.FormStates))
 
         Select Case _currentLog.MYLOGMODE
             Case LogModeEnum.GENERAL

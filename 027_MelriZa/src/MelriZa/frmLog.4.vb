@@ -4,24 +4,14 @@ Namespace MelriZa
 Partial Public Class frmLog
     Inherits System.Windows.Forms.Form
 
-    'Gestione del Button Ok della Gui Log
+    ' Cancel: ends the log of this mode and closes without saving its settings (OK saves them).
     Private Sub ApplyAndClose(sender As System.Object, e As System.EventArgs) Handles Cancel_Button.Click
-        _currentLog.Gestione_Log_End(0, UBound(W7kHE9rWcbWLx9JQ3mTM.GlobalData.FormStates), False, "", "")
+        _currentLog.Gestione_Log_End(0, UBound(MelriZaCommonModule.FormStates), False, "", "")
 
         Select Case _currentLog.MYLOGMODE
 
             Case LogModeEnum.GENERAL
                 'GENERALMODE
-                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "triggerModeLogging_Enable", _loggingEnableValue, False, False)
-                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "triggerModeLogging_Condition", _loggingConditionValue, False, False)
-                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "triggerModeLogging_sBefore", _loggingBeforeValue, False, False)
-                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "triggerModeLogging_sAfter", _loggingAfterValue, False, False)
-                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "triggerModeLogging_forEver", _loggingForeverValue, False, False)
-                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "triggerModeAlternativeInterval_Enable", _alternativeIntervalEnableValue, False, False)
-                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "triggerModeAlternativeInterval_Condition", _alternativeIntervalConditionValue, False, False)
-                ' This key has the prefix triggerModeLoggingAlternativeInterval, unlike its Enable
-                ' and Condition keys. Renaming it writes to a different key.
-                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "triggerModeLoggingAlternativeInterval_sAfter", _alternativeIntervalAfterValue, False, False)
 
                 ' Dispose, Nothing and the Exist flag change together so the flag always matches
                 ' the reference. The window must exist here, or Dispose throws
@@ -33,14 +23,6 @@ Partial Public Class frmLog
                 AppContext.AppContext.MainWindow.SBL_LogAutoIco.Visible = False
 
             Case LogModeEnum.FIXEDAREA 'LOG_FIXEDAREAMODE
-                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "BackGroundLog", "triggerModeLogging_Enable", _loggingEnableValue, False, False)
-                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "BackGroundLog", "triggerModeLogging_Condition", _loggingConditionValue, False, False)
-                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "BackGroundLog", "triggerModeLogging_sBefore", _loggingBeforeValue, False, False)
-                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "BackGroundLog", "triggerModeLogging_sAfter", _loggingAfterValue, False, False)
-                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "BackGroundLog", "triggerModeLogging_forEver", _loggingForeverValue, False, False)
-                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "BackGroundLog", "triggerModeAlternativeInterval_Enable", _alternativeIntervalEnableValue, False, False)
-                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "BackGroundLog", "triggerModeAlternativeInterval_Condition", _alternativeIntervalConditionValue, False, False)
-                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "BackGroundLog", "triggerModeLoggingAlternativeInterval_sAfter", _alternativeIntervalAfterValue, False, False)
 
                 ApplicationState.LogService.BackGroundLogEnabled.Dispose()
                 ApplicationState.LogService.BackGroundLogEnabled = Nothing
@@ -191,27 +173,27 @@ Partial Public Class frmLog
                     ConditionTextBox.SelectionStart = IndexInizio
                     ConditionTextBox.SelectionLength = indexFine - IndexInizio - 1
 
-                    W7kHE9rWcbWLx9JQ3mTM.GlobalData.CurrentConfig.forzaCanaleControlloCheck = Calibration.CalibrationLoader.StoredText
-                    W7kHE9rWcbWLx9JQ3mTM.GlobalData.CurrentConfig.forzaTipoControlloCheck = Calibration.CalibrationLoader.StoredCount
-                    W7kHE9rWcbWLx9JQ3mTM.GlobalData.CurrentConfig.forzaCanaleNomeControllo = ""
+                    MelriZaCommonModule.CurrentConfig.forzaCanaleControlloCheck = Calibration.CalibrationLoader.StoredText
+                    MelriZaCommonModule.CurrentConfig.forzaTipoControlloCheck = Calibration.CalibrationLoader.StoredCount
+                    MelriZaCommonModule.CurrentConfig.forzaCanaleNomeControllo = ""
                     ' These globals are set before the dialog and are not restored afterwards,
                     ' unlike PrintState.
-                    W7kHE9rWcbWLx9JQ3mTM.GlobalData.CurrentConfig.forzaCanaleDatiIncolonnatiAlias = 0
+                    MelriZaCommonModule.CurrentConfig.forzaCanaleDatiIncolonnatiAlias = 0
 
                     ClientHelpers.ClientUtilityModule.RememberDevice(FieldArray(0).ToUpper)
 
                     'Scegli Il canale a partire dal testo selezionato
-                    W7kHE9rWcbWLx9JQ3mTM.GlobalData.CurrentConfig.cTipoControlloDAlias = True
-                    W7kHE9rWcbWLx9JQ3mTM.GlobalData.CurrentConfig.TipoControlloDatiIncolonnati2_Checked = False
-                    W7kHE9rWcbWLx9JQ3mTM.GlobalData.CurrentConfig.ControlloTipoPAeD = "Channels"
-                    W7kHE9rWcbWLx9JQ3mTM.GlobalData.CurrentConfig.controllaSoloCanaliImportazione = False
-                    W7kHE9rWcbWLx9JQ3mTM.GlobalData.CurrentConfig.ControlloAliasG = True
+                    MelriZaCommonModule.CurrentConfig.cTipoControlloDAlias = True
+                    MelriZaCommonModule.CurrentConfig.TipoControlloDatiIncolonnati2_Checked = False
+                    MelriZaCommonModule.CurrentConfig.ControlloTipoPAeD = "Channels"
+                    MelriZaCommonModule.CurrentConfig.controllaSoloCanaliImportazione = False
+                    MelriZaCommonModule.CurrentConfig.ControlloAliasG = True
 
 
                     ' Resizes to a single entry, discarding previous contents. Only entry 0 is
                     ' used below.
-                    ReDim W7kHE9rWcbWLx9JQ3mTM.GlobalData.ColumnDefinitions(0)
-                    W7kHE9rWcbWLx9JQ3mTM.GlobalData.ColumnDefinitions(0).Reset()
+                    ReDim MelriZaCommonModule.ColumnDefinitions(0)
+                    MelriZaCommonModule.ColumnDefinitions(0).Reset()
 
 
                     ' A leading "*" marks a numeric id, kept in Alignment. Otherwise the text is a
@@ -222,19 +204,19 @@ Partial Public Class frmLog
                         CommentoID = FieldArray(1).Replace("*", "")
 
                         If IsNumeric(CommentoID) Then
-                            W7kHE9rWcbWLx9JQ3mTM.GlobalData.ColumnDefinitions(0).Alignment = CInt(CommentoID)
+                            MelriZaCommonModule.ColumnDefinitions(0).Alignment = CInt(CommentoID)
                         End If
 
 
                     Else
 
-                        W7kHE9rWcbWLx9JQ3mTM.GlobalData.ColumnDefinitions(0).Name = FieldArray(1).Trim
+                        MelriZaCommonModule.ColumnDefinitions(0).Name = FieldArray(1).Trim
                     End If
 
 
-                    W7kHE9rWcbWLx9JQ3mTM.GlobalData.CurrentConfig.cTipoControlloDAlias = True
-                    W7kHE9rWcbWLx9JQ3mTM.GlobalData.CurrentConfig.TipoControlloDatiIncolonnati2_Checked = False
-                    W7kHE9rWcbWLx9JQ3mTM.GlobalData.CurrentConfig.ControlloTipoPAeD = "Channels"
+                    MelriZaCommonModule.CurrentConfig.cTipoControlloDAlias = True
+                    MelriZaCommonModule.CurrentConfig.TipoControlloDatiIncolonnati2_Checked = False
+                    MelriZaCommonModule.CurrentConfig.ControlloTipoPAeD = "Channels"
 
                     Dim bStampaVecchioStato As Boolean
 
@@ -243,30 +225,30 @@ Partial Public Class frmLog
                     bStampaVecchioStato = AppContext.AppContext.PrintState
                     AppContext.AppContext.PrintState = True
 
-                    W7kHE9rWcbWLx9JQ3mTM.GlobalData.RetryCount = -1
+                    MelriZaCommonModule.RetryCount = -1
                     AppAccessors.AppGateway.Forms.frmDeviceChannel.ShowDialog(AppAccessors.AppGateway.Forms.frmMDI)
 
                     AppContext.AppContext.PrintState = bStampaVecchioStato
 
                     ' An empty IOname leaves the formula unchanged, for example when no channel is
                     ' chosen.
-                    If W7kHE9rWcbWLx9JQ3mTM.GlobalData.CurrentConfig.IOname <> "" Then
-                        If W7kHE9rWcbWLx9JQ3mTM.GlobalData.CurrentConfig.IsAnalogic Then
-                            If W7kHE9rWcbWLx9JQ3mTM.GlobalData.ColumnDefinitions(0).Name <> "" Then
-                                Dim commentoID As String = W7kHE9rWcbWLx9JQ3mTM.GlobalData.ColumnDefinitions(0).Name
+                    If MelriZaCommonModule.CurrentConfig.IOname <> "" Then
+                        If MelriZaCommonModule.CurrentConfig.IsAnalogic Then
+                            If MelriZaCommonModule.ColumnDefinitions(0).Name <> "" Then
+                                Dim commentoID As String = MelriZaCommonModule.ColumnDefinitions(0).Name
                                 ' Substring(0, IndexInizio) keeps everything through "{", and
                                 ' Substring(indexFine - 1) keeps "}" onward. In the example,
                                 ' IOname "D2" with id "*4" gives "{D2,*4}>0". Setting Text raises
                                 ' TextChanged, which recompiles the formula.
-                                ConditionTextBox.Text = ConditionTextBox.Text.Substring(0, IndexInizio) & W7kHE9rWcbWLx9JQ3mTM.GlobalData.CurrentConfig.IOname & "," & commentoID & ConditionTextBox.Text.Substring(indexFine - 1, ConditionTextBox.Text.Length - indexFine + 1)
+                                ConditionTextBox.Text = ConditionTextBox.Text.Substring(0, IndexInizio) & MelriZaCommonModule.CurrentConfig.IOname & "," & commentoID & ConditionTextBox.Text.Substring(indexFine - 1, ConditionTextBox.Text.Length - indexFine + 1)
                             End If
 
                         Else
                             ' Digital channels are written back as "*" plus Alignment, and only
                             ' when it is 0 or more.
-                            If Val(W7kHE9rWcbWLx9JQ3mTM.GlobalData.ColumnDefinitions(0).Alignment) > -1 Then
-                                Dim commentoID As String = "*" & CStr(W7kHE9rWcbWLx9JQ3mTM.GlobalData.ColumnDefinitions(0).Alignment).Trim
-                                ConditionTextBox.Text = ConditionTextBox.Text.Substring(0, IndexInizio) & W7kHE9rWcbWLx9JQ3mTM.GlobalData.CurrentConfig.IOname & "," & commentoID & ConditionTextBox.Text.Substring(indexFine - 1, ConditionTextBox.Text.Length - indexFine + 1)
+                            If Val(MelriZaCommonModule.ColumnDefinitions(0).Alignment) > -1 Then
+                                Dim commentoID As String = "*" & CStr(MelriZaCommonModule.ColumnDefinitions(0).Alignment).Trim
+                                ConditionTextBox.Text = ConditionTextBox.Text.Substring(0, IndexInizio) & MelriZaCommonModule.CurrentConfig.IOname & "," & commentoID & ConditionTextBox.Text.Substring(indexFine - 1, ConditionTextBox.Text.Length - indexFine + 1)
                             End If
 
                         End If
@@ -288,7 +270,7 @@ Partial Public Class frmLog
         Me.ConditionResultTextBox.Text = ""
 
         'Calcolo formula
-        Me._currentLog.triggerModeLogging.SetFormula(AppContext.AppContext.CalculationContext, W7kHE9rWcbWLx9JQ3mTM.GlobalData.IsGridVisible, ConditionTextBox.Text, True, AppContext.AppContext.AlterDevice)
+        Me._currentLog.triggerModeLogging.SetFormula(AppContext.AppContext.CalculationContext, MelriZaCommonModule.IsGridVisible, ConditionTextBox.Text, True, AppContext.AppContext.AlterDevice)
 
 
     End Sub
@@ -318,7 +300,7 @@ Partial Public Class frmLog
         Me.ConditionResultTextBoxAlternativeInterval.Text = ""
 
         'Calcolo formula
-        Me._currentLog.triggerModeAlternativeInterval.SetFormula(AppContext.AppContext.CalculationContext, W7kHE9rWcbWLx9JQ3mTM.GlobalData.IsGridVisible, Me.ConditionTextBoxAlternativeInterval.Text, True, AppContext.AppContext.AlterDevice)
+        Me._currentLog.triggerModeAlternativeInterval.SetFormula(AppContext.AppContext.CalculationContext, MelriZaCommonModule.IsGridVisible, Me.ConditionTextBoxAlternativeInterval.Text, True, AppContext.AppContext.AlterDevice)
 
     End Sub
 

@@ -40,7 +40,7 @@ Public Class frmMDI
         MainWindowModule.ContentPanel = FixedScreensContainer
         MainWindowModule.SideSplitter = FixedScreensExpandableSplitter
         MainWindowModule.SideStatusStrip = LogFixedAreaStatusStrip
-        MainWindowModule.LogStrip = LogStatusStrip
+        MainWindowModule.PrimaryStatusStrip = LogStatusStrip
         MainWindowModule.SecondaryStatusStrip = MainStatusStrip
         ' Set in the constructor, so code running during Load can already reach this form through
         ' AppContext.
@@ -51,7 +51,7 @@ Public Class frmMDI
 
         ' farlo una sola volta all'avvio
 
-        SessionState.ZoomFactor = ECTSCLibrary2.screenInfo.GetScreenBasedMultiplier(Me)
+        MelriZaCommonModule.ZoomFactor = ECTSCLibrary2.screenInfo.GetScreenBasedMultiplier(Me)
 
         ' --------------- --------------- Gestione schermetti
 
@@ -141,14 +141,14 @@ Public Class frmMDI
 
             Else
 
-                If SessionState.CFG_AUTORESTORE Then
+                If MelriZaCommonModule.CFG_AUTORESTORE Then
                     ' Both flags are cleared before they are acted on, so each restore happens
                     ' only once. When both are set, the import runs before LoadWorkspace.
-                    SessionState.CFG_AUTORESTORE = False
+                    MelriZaCommonModule.CFG_AUTORESTORE = False
                     WorkspaceModule.ImportWorkspace()
                 End If
-                If SessionState.ValidationPassed Then
-                    SessionState.ValidationPassed = False
+                If MelriZaCommonModule.ValidationPassed Then
+                    MelriZaCommonModule.ValidationPassed = False
                     WorkspaceModule.LoadWorkspace()
                 End If
             End If
@@ -195,7 +195,7 @@ Public Class frmMDI
         ' A value of -1 means no active display window, and then no hot key is forwarded. The
         ' window must also be in the Normal load state.
         If ActiveScreenIndex > -1 Then
-            If SessionState.ItemControllers(ActiveScreenIndex).FormState = CalibrationTools.LoadStatus.Normal Then
+            If MelriZaCommonModule.ItemControllers(ActiveScreenIndex).FormState = CalibrationTools.LoadStatus.Normal Then
                 If My.Computer.Keyboard.CtrlKeyDown Then
                     key = key Or System.Windows.Forms.Keys.Control
                 End If
@@ -204,7 +204,7 @@ Public Class frmMDI
                 End If
                 Dim ev As New System.Windows.Forms.KeyEventArgs(key)
 
-                SessionState.ItemControllers(ActiveScreenIndex).AttivaHotKey(Me, ev)
+                MelriZaCommonModule.ItemControllers(ActiveScreenIndex).AttivaHotKey(Me, ev)
 
             End If
         End If
@@ -496,12 +496,12 @@ Public Class frmMDI
     End Sub
 
     Private Sub DisplayList_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles DisplayList.Click
-        CalibrationTools.CloseWindowByIndex(CalibrationTools.CurrentWindowIndex)
+        CalibrationTools.CloseWindowByIndex(CalibrationTools.currentActivePageNO)
     End Sub
 
     ''' <summary>
     ''' MouseDown fires before Click, so ActiveWindowProvider sees the press before the window at
-    ''' CurrentWindowIndex is closed.
+    ''' currentActivePageNO is closed.
     ''' </summary>
     Private Sub DisplayList_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles DisplayList.MouseDown
         ActiveWindowProvider.HandleMouseDown(sender, e)
@@ -527,59 +527,58 @@ Public Class frmMDI
     Private Sub CommunicationLine_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CommunicationLine.Click
         ' After requesting the pot action, the button is disabled so it cannot be pressed again
         ' until something sets CommunicationLineEnabled back to True.
-        CalibrationTools.CloseWindowByIndex(CalibrationTools.CurrentWindowIndex)
+        CalibrationTools.CloseWindowByIndex(CalibrationTools.currentActivePageNO)
         MainWindowModule.RequestPotAction()
         Me.CommunicationLineEnabled = False
     End Sub
 
     Private Sub LogF3Command_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles LogF3Command.Click
-        ' This runs LogService.ClickButtonManual, the same call as ManualLogMenu_Click.
-        CalibrationTools.CloseWindowByIndex(CalibrationTools.CurrentWindowIndex)
-        LogService.ClickButtonManual()
-    End Sub
-
-    Private Sub LogManMainCommand_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles LogManMainCommand.Click
-        CalibrationTools.CloseWindowByIndex(CalibrationTools.CurrentWindowIndex)
+        CalibrationTools.CloseWindowByIndex(CalibrationTools.currentActivePageNO)
         LogService.ClickButtonStop()
     End Sub
 
+    Private Sub LogManMainCommand_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles LogManMainCommand.Click
+        CalibrationTools.CloseWindowByIndex(CalibrationTools.currentActivePageNO)
+        LogService.ClickButtonManual()
+    End Sub
+
     Private Sub WriteReadablePageCommand_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles WriteReadablePageCommand.Click
-        CalibrationTools.CloseWindowByIndex(CalibrationTools.CurrentWindowIndex)
+        CalibrationTools.CloseWindowByIndex(CalibrationTools.currentActivePageNO)
         ' This runs LogService.BTRUn, the same call as RunMenu_Click.
         LogService.BTRUn()
     End Sub
 
     Private Sub WriteReadableXLSPageCommand_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles WriteReadableXLSPageCommand.Click
-        CalibrationTools.CloseWindowByIndex(CalibrationTools.CurrentWindowIndex)
+        CalibrationTools.CloseWindowByIndex(CalibrationTools.currentActivePageNO)
         ' This runs LogService.STSTOP, the same call as StopMenu_Click.
         LogService.STSTOP()
     End Sub
 
     Private Sub StoreCommand_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles StoreCommand.Click
-        CalibrationTools.CloseWindowByIndex(CalibrationTools.CurrentWindowIndex)
+        CalibrationTools.CloseWindowByIndex(CalibrationTools.currentActivePageNO)
         MainWindowModule.HandleF2Key()
     End Sub
 
     Private Sub PotCommand_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles PotCommand.Click
-        CalibrationTools.CloseWindowByIndex(CalibrationTools.CurrentWindowIndex)
+        CalibrationTools.CloseWindowByIndex(CalibrationTools.currentActivePageNO)
         PollingModule.RunPeriodicScan()
     End Sub
 
     Private Sub SettingsMenu2_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SettingsMenu2.Click
-        CalibrationTools.CloseWindowByIndex(CalibrationTools.CurrentWindowIndex)
+        CalibrationTools.CloseWindowByIndex(CalibrationTools.currentActivePageNO)
         MainWindowModule.ShowOptionsDialog()
     End Sub
 
     Private Sub AboutM_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles AboutM.Click
-        CalibrationTools.CloseWindowByIndex(CalibrationTools.CurrentWindowIndex)
+        CalibrationTools.CloseWindowByIndex(CalibrationTools.currentActivePageNO)
         MainWindowModule.ShowModalForm()
     End Sub
 
     Private Sub AlarmCommand_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles AlarmCommand.Click
-        CalibrationTools.CloseWindowByIndex(CalibrationTools.CurrentWindowIndex)
+        CalibrationTools.CloseWindowByIndex(CalibrationTools.currentActivePageNO)
         ' The alarm command acts only while the grid is visible. It toggles alarm mode: stop if
         ' running, otherwise ask through frmAlarm.
-        If SessionState.IsGridVisible Then
+        If MelriZaCommonModule.IsGridVisible Then
             If AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Then
                 AppContext.AppContext.AlarmManager.StopAlarmMode()
                 AppContext.AppContext.hk_MDIFrmDisplays.AlarmCommand.Image = My.Resources.blue_light
@@ -594,7 +593,7 @@ Public Class frmMDI
                     If AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Then
                         AppContext.AppContext.hk_MDIFrmDisplays.AlarmCommand.Image = My.Resources.blue_light_hi
                     Else
-                        MessageBoxHelper.ShowMessage(Me, AppContext.AppContext.AlarmMessage, AppContext.AppContext.AlarmTitle, SessionState.OperatorName, MsgBoxStyle.OkOnly, 600, New String() {})
+                        MessageBoxHelper.ShowMessage(Me, AppContext.AppContext.AlarmMessage, AppContext.AppContext.AlarmTitle, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 600, New String() {})
                     End If
                 End If
             End If
@@ -610,21 +609,21 @@ Public Class frmMDI
     End Sub
 
     Private Sub WindowListMenu_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles WindowListMenu.Click
-        CalibrationTools.CloseWindowByIndex(CalibrationTools.CurrentWindowIndex)
+        CalibrationTools.CloseWindowByIndex(CalibrationTools.currentActivePageNO)
     End Sub
 
     Private Sub Immaginericerca2_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Immaginericerca2.Click
-        CalibrationTools.CloseWindowByIndex(CalibrationTools.CurrentWindowIndex)
+        CalibrationTools.CloseWindowByIndex(CalibrationTools.currentActivePageNO)
     End Sub
 
     Private Sub Testoricerca_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles Testoricerca.Enter
-        CalibrationTools.CloseWindowByIndex(CalibrationTools.CurrentWindowIndex)
+        CalibrationTools.CloseWindowByIndex(CalibrationTools.currentActivePageNO)
     End Sub
 
     Private Sub frmMDI_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
-        ' Every activation of this form closes the window at CurrentWindowIndex, as most toolbar
+        ' Every activation of this form closes the window at currentActivePageNO, as most toolbar
         ' commands here also do before their action.
-        CalibrationTools.CloseWindowByIndex(CalibrationTools.CurrentWindowIndex)
+        CalibrationTools.CloseWindowByIndex(CalibrationTools.currentActivePageNO)
     End Sub
 
 

@@ -24,7 +24,7 @@ Namespace MelriZa
             If Not EnabledRow(_mainGrid, 3) Or Not EnabledRow(_mainGrid, 5) Or Not EnabledRow(_mainGrid, 6) Then Exit Sub 'indirizzo della memoria, dimensione memoria, raggruppa
             Dim Src As String
             Src = CStr(_mainGrid.Rows(3).Cells(_TmpColumnIndex).Value)
-            Dim DimensioneMemoria As Integer = FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible)
+            Dim DimensioneMemoria As Integer = FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)
             Dim DimensioneMemoria2 As Integer
             Try
                 DimensioneMemoria2 = CInt(StringModule.ValTollerante_EsaDecSeparatori(CStr(_mainGrid.Rows(5).Cells(_TmpColumnIndex).Value), False))
@@ -58,11 +58,11 @@ Namespace MelriZa
                 Case 3 '128 bit (Reserved)
             End Select
 
-            RifCtlSrc.VarAddressAndSize.CalcolaIndirizzoASize(gLW5RSrSGkRMrniuSOLR.AppContext.ElfCommAllInOne(0).ECTCommObj, RifCtlSrc.DbMisBasePuro_get(), W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, Src, 0)
+            RifCtlSrc.VarAddressAndSize.CalcolaIndirizzoASize(gLW5RSrSGkRMrniuSOLR.AppContext.ElfCommAllInOne(0).ECTCommObj, RifCtlSrc.DbMisBasePuro_get(), MelriZaCommonModule.IsGridVisible, Src, 0)
             ' This is set after the address is recomputed, so the typed size is the last value
             ' written.
-            RifCtlSrc.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible) = DimensioneMemoria2
-            If RifCtlSrc.VarAddressAndSize.VarSource.Type = CalneZa.ECTConst.AddressType.Variable Then RifCtlSrc.VarAddressAndSize.VarSource.VariableDesignedSize(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible) = DimensioneMemoria2
+            RifCtlSrc.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = DimensioneMemoria2
+            If RifCtlSrc.VarAddressAndSize.VarSource.Type = CalneZa.ECTConst.AddressType.Variable Then RifCtlSrc.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible) = DimensioneMemoria2
 
             ' The check runs before the new address is written back, since it compares the clone
             ' with the still unchanged active control.
@@ -74,7 +74,7 @@ Namespace MelriZa
             End If
             If Not gLW5RSrSGkRMrniuSOLR.AppContext.ElfCommAllInOne(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Or RifCtlSrc.VarAddressAndSize.VarSource.Type = CalneZa.ECTConst.AddressType.StaticTable Then 'Se FullAddress-><0x00000000> altrimenti <Testo Link>
                 ' Hex gives upper case with no leading zeros, so address 6699 becomes "0x1A2B".
-                FormController.ActiveControl.CustomTitle = "0x" & Hex(RifCtlSrc.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).ReadOnlyAddressValue())
+                FormController.ActiveControl.CustomTitle = "0x" & Hex(RifCtlSrc.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue())
                 ' Str puts a leading space before positive numbers and Trim drops it, so index 5
                 ' gives "0x1A2B(*5)".
                 If RifCtlSrc.VarAddressAndSize.VarSource.Type = CalneZa.ECTConst.AddressType.StaticTable Then FormController.ActiveControl.CustomTitle = FormController.ActiveControl.CustomTitle & "(*" & Trim(Str(RifCtlSrc.VarAddressAndSize.VarSource.StaticTableIndex)) & ")" 'Il numero nella tabella!!!!!
@@ -182,12 +182,12 @@ Namespace MelriZa
             If Title = True Then
                 _mainGrid.Rows(8).Cells(_TmpColumnIndex).Value = FormController.ActiveControl.CustomTitle
                 ' The title row is shown only when the active window text type code is 1.
-                _mainGrid.Rows(8).Visible = W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(App.DeviceStatus.CalibrationTools.GetActiveWindowIndex()).GetTextTypeCode() = 1
+                _mainGrid.Rows(8).Visible = MelriZaCommonModule.ItemControllers(App.DeviceStatus.CalibrationTools.GetActiveWindowIndex()).GetTextTypeCode() = 1
 
                 Me._mainGrid.AutoResizeRowHeadersWidth(DataGridViewRowHeadersWidthSizeMode.AutoSizeToAllHeaders)
                 Me._mainGrid.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells)
 
-                _appearanceGrid.Rows(0).Cells(_TmpColumnIndex).Value = FontModule.StringaFonte(W7kHE9rWcbWLx9JQ3mTM.AppState.Fonte_Testo_Title)
+                _appearanceGrid.Rows(0).Cells(_TmpColumnIndex).Value = FontModule.StringaFonte(MelriZaCommonModule.Fonte_Testo_Title)
                 ' The title font is filled in but its row stays hidden.
                 _appearanceGrid.Rows(0).Visible = False
                 _appearanceGrid.Rows(2).Cells(_TmpColumnIndex).Style.BackColor = Color.Black

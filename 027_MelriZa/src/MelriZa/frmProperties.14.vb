@@ -71,7 +71,7 @@ Partial Public Class frmProperties
 
                     Case ECTConst.AddressType.At_Fisic_Address
 
-                        CodiceVarAddress = "0x" & Hex(FormController.ActiveControl.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.DisplayDefaults.IsGridVisible).ReadOnlyAddressValue())
+                        CodiceVarAddress = "0x" & Hex(FormController.ActiveControl.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue())
 
 
                     Case ECTConst.AddressType.At_Factory_Name : CodiceVarAddress = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
@@ -86,7 +86,7 @@ Partial Public Class frmProperties
 
             End If
 
-            .Rows(5).Cells(_valueColumn).Value = Trim(Str(FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.DisplayDefaults.IsGridVisible)))
+            .Rows(5).Cells(_valueColumn).Value = Trim(Str(FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)))
 
             .Rows(5).Visible = True
 
@@ -111,22 +111,22 @@ Partial Public Class frmProperties
 
         With _appearanceGrid
 
-            .Rows(0).Cells(_valueColumn).Value = StringaFonte(W7kHE9rWcbWLx9JQ3mTM.DisplayDefaults.DefaultFontValue)
+            .Rows(0).Cells(_valueColumn).Value = StringaFonte(MelriZaCommonModule.DefaultFontValue)
             ' The default font is still written to row 0 even though the row is hidden.
             .Rows(0).Visible = False
 
-            .Rows(2).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(W7kHE9rWcbWLx9JQ3mTM.DisplayDefaults.MarginLeft)
+            .Rows(2).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.MarginLeft)
             .Rows(2).Visible = True
 
-            .Rows(4).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(W7kHE9rWcbWLx9JQ3mTM.DisplayDefaults.MarginTop)
+            .Rows(4).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.MarginTop)
 
             .Rows(4).Visible = True
 
-            .Rows(6).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(W7kHE9rWcbWLx9JQ3mTM.DisplayDefaults.PageWidth)
+            .Rows(6).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.PageWidth)
 
             .Rows(6).Visible = True
 
-            .Rows(8).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(W7kHE9rWcbWLx9JQ3mTM.DisplayDefaults.PageHeight)
+            .Rows(8).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.PageHeight)
 
             .Rows(8).Visible = True
 
@@ -194,7 +194,7 @@ Partial Public Class frmProperties
             ' ==============================================================================
             Dim pt As Font
 
-            pt = New Font(DefaultFont.Name, GetCustomFontSize(W7kHE9rWcbWLx9JQ3mTM.DisplayDefaults.ZoomFactor), FontStyle.Bold)
+            pt = New Font(DefaultFont.Name, GetCustomFontSize(MelriZaCommonModule.ZoomFactor), FontStyle.Bold)
 
             .Rows(0).Cells(_valueColumn).Value = System.IO.Path.GetFileNameWithoutExtension(FormController.ActiveControl.DbMisBase_get())
 
@@ -218,7 +218,7 @@ Partial Public Class frmProperties
 
             ' CAMPI SALVATO SU RECORD DI DATABASE 
             ' ==============================================================================
-            .Rows(9).Cells(_valueColumn).Value = FormController.ActiveControl.DtbDescription(W7kHE9rWcbWLx9JQ3mTM.DisplayDefaults.ThresholdLevel)
+            .Rows(9).Cells(_valueColumn).Value = FormController.ActiveControl.DtbDescription(MelriZaCommonModule.ThresholdLevel)
 
             .Rows(9).Visible = True
 
@@ -227,7 +227,7 @@ Partial Public Class frmProperties
             .Rows(10).Visible = True
 
 
-            .Rows(7).Cells(_valueColumn).Value = FormController.ActiveControl.DtbTitle(W7kHE9rWcbWLx9JQ3mTM.DisplayDefaults.ThresholdLevel)
+            .Rows(7).Cells(_valueColumn).Value = FormController.ActiveControl.DtbTitle(MelriZaCommonModule.ThresholdLevel)
 
             .Rows(7).Visible = True
 
@@ -430,7 +430,7 @@ Partial Public Class frmProperties
 
             With Me._appearanceGrid
 
-                .Rows(0).Cells(_valueColumn).Value = StringaFonte(W7kHE9rWcbWLx9JQ3mTM.DisplayDefaults.DefaultFontValue)
+                .Rows(0).Cells(_valueColumn).Value = StringaFonte(MelriZaCommonModule.DefaultFontValue)
                 .Rows(0).Visible = False
 
                 ' In the LED view, rows 6 and 8 get fixed black and white instead of the display

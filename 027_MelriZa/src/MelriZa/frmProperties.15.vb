@@ -26,7 +26,7 @@ Partial Public Class frmProperties
     ''' FormController.ActiveControl, so that control must be set before this is called.
     ''' </summary>
     Public Sub Proprieta_CTRL_TIPO_GAUGE()
-        Dim UpFont As New Font(Control.DefaultFont.Name, GetCustomFontSize(W7kHE9rWcbWLx9JQ3mTM.DisplaySettings.ZoomFactor), FontStyle.Bold)
+        Dim UpFont As New Font(Control.DefaultFont.Name, GetCustomFontSize(MelriZaCommonModule.ZoomFactor), FontStyle.Bold)
 
         Me._mainGrid.Rows(0).Cells(m_iMachinaResources).Value = System.IO.Path.GetFileNameWithoutExtension(FormController.ActiveControl.DbMisBase_get()) 'DBENAME
 
@@ -49,13 +49,13 @@ Partial Public Class frmProperties
         Me._mainGrid.Rows(2).Cells(m_iMachinaResources).Value = FormController.ActiveControl.AlignToDB
         Me._mainGrid.Rows(2).Visible = True
 
-        Me._mainGrid.Rows(9).Cells(m_iMachinaResources).Value = FormController.ActiveControl.DtbDescription(W7kHE9rWcbWLx9JQ3mTM.DisplaySettings.ThresholdLevel)
+        Me._mainGrid.Rows(9).Cells(m_iMachinaResources).Value = FormController.ActiveControl.DtbDescription(MelriZaCommonModule.ThresholdLevel)
         Me._mainGrid.Rows(9).Visible = True
 
         Me._mainGrid.Rows(10).Cells(m_iMachinaResources).Value = FormController.ActiveControl.CustomDescription
         Me._mainGrid.Rows(10).Visible = True
 
-        Me._mainGrid.Rows(7).Cells(m_iMachinaResources).Value = FormController.ActiveControl.DtbTitle(W7kHE9rWcbWLx9JQ3mTM.DisplaySettings.ThresholdLevel)
+        Me._mainGrid.Rows(7).Cells(m_iMachinaResources).Value = FormController.ActiveControl.DtbTitle(MelriZaCommonModule.ThresholdLevel)
         Me._mainGrid.Rows(7).Visible = True
 
         Me._mainGrid.Rows(8).Cells(m_iMachinaResources).Value = FormController.ActiveControl.CustomTitle
@@ -193,7 +193,7 @@ Partial Public Class frmProperties
     ''' </summary>
     Public Sub Proprieta_CTRL_TIPO_THREESTATE()
 
-        Dim UpFont As New Font(Control.DefaultFont.Name, GetCustomFontSize(W7kHE9rWcbWLx9JQ3mTM.DisplaySettings.ZoomFactor), FontStyle.Bold)
+        Dim UpFont As New Font(Control.DefaultFont.Name, GetCustomFontSize(MelriZaCommonModule.ZoomFactor), FontStyle.Bold)
 
         Me._mainGrid.Rows(0).Cells(m_iMachinaResources).Value = System.IO.Path.GetFileNameWithoutExtension(FormController.ActiveControl.DbMisBase_get()) 'DBENAME
         Me._mainGrid.Rows(0).Visible = True
@@ -212,13 +212,13 @@ Partial Public Class frmProperties
         Me._mainGrid.Rows(2).Cells(m_iMachinaResources).Value = FormController.ActiveControl.AlignToDB
         Me._mainGrid.Rows(2).Visible = True
 
-        Me._mainGrid.Rows(9).Cells(m_iMachinaResources).Value = FormController.ActiveControl.DtbDescription(W7kHE9rWcbWLx9JQ3mTM.DisplaySettings.ThresholdLevel)
+        Me._mainGrid.Rows(9).Cells(m_iMachinaResources).Value = FormController.ActiveControl.DtbDescription(MelriZaCommonModule.ThresholdLevel)
         Me._mainGrid.Rows(9).Visible = True
 
         Me._mainGrid.Rows(10).Cells(m_iMachinaResources).Value = FormController.ActiveControl.CustomDescription
         Me._mainGrid.Rows(10).Visible = True
 
-        Me._mainGrid.Rows(7).Cells(m_iMachinaResources).Value = FormController.ActiveControl.DtbTitle(W7kHE9rWcbWLx9JQ3mTM.DisplaySettings.ThresholdLevel)
+        Me._mainGrid.Rows(7).Cells(m_iMachinaResources).Value = FormController.ActiveControl.DtbTitle(MelriZaCommonModule.ThresholdLevel)
         Me._mainGrid.Rows(7).Visible = True
 
         Me._mainGrid.Rows(8).Cells(m_iMachinaResources).Value = FormController.ActiveControl.CustomTitle

@@ -46,11 +46,11 @@ Partial Public Class frmProperties
 
             _mainGrid.Rows(2).Cells(VarsColumn).Value = .AlignToDB
             _mainGrid.Rows(2).Visible = True
-            _mainGrid.Rows(9).Cells(VarsColumn).Value = .DtbDescription(AppState.Settings.ThresholdLevel)
+            _mainGrid.Rows(9).Cells(VarsColumn).Value = .DtbDescription(MelriZaCommonModule.ThresholdLevel)
             _mainGrid.Rows(9).Visible = True
             _mainGrid.Rows(10).Cells(VarsColumn).Value = .CustomDescription
             _mainGrid.Rows(10).Visible = True
-            _mainGrid.Rows(7).Cells(VarsColumn).Value = .DtbTitle(AppState.Settings.ThresholdLevel)
+            _mainGrid.Rows(7).Cells(VarsColumn).Value = .DtbTitle(MelriZaCommonModule.ThresholdLevel)
             _mainGrid.Rows(7).Visible = True
             _mainGrid.Rows(8).Cells(VarsColumn).Value = .CustomTitle
             _mainGrid.Rows(8).Visible = True
@@ -116,19 +116,19 @@ Partial Public Class frmProperties
             ' PAGINA CUSTOMIZZAZIONE
             ' ------------------------------------------------------------------
 
-            _appearanceGrid.Rows(0).Cells(VarsColumn).Value = StringaFonte(AppState.Settings.DefaultFont)
+            _appearanceGrid.Rows(0).Cells(VarsColumn).Value = StringaFonte(MelriZaCommonModule.DefaultFont)
             ' Row 0 is filled but kept hidden.
             _appearanceGrid.Rows(0).Visible = False
             ' The even rows show colours taken from the settings, and the odd rows show the
             ' control's own colours. Rows 10 to 13 stay hidden for this control type.
-            _appearanceGrid.Rows(2).Cells(VarsColumn).Style.BackColor = GetNETColorFromInt(AppState.Settings.MarginLeft)
+            _appearanceGrid.Rows(2).Cells(VarsColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.MarginLeft)
             _appearanceGrid.Rows(2).Visible = True
 
-            _appearanceGrid.Rows(4).Cells(VarsColumn).Style.BackColor = GetNETColorFromInt(AppState.Settings.MarginTop)
+            _appearanceGrid.Rows(4).Cells(VarsColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.MarginTop)
             _appearanceGrid.Rows(4).Visible = True
-            _appearanceGrid.Rows(6).Cells(VarsColumn).Style.BackColor = GetNETColorFromInt(AppState.Settings.PageWidth)
+            _appearanceGrid.Rows(6).Cells(VarsColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.PageWidth)
             _appearanceGrid.Rows(6).Visible = True
-            _appearanceGrid.Rows(8).Cells(VarsColumn).Style.BackColor = GetNETColorFromInt(AppState.Settings.PageHeight)
+            _appearanceGrid.Rows(8).Cells(VarsColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.PageHeight)
             _appearanceGrid.Rows(8).Visible = True
 
             _appearanceGrid.Rows(10).Visible = False
@@ -233,7 +233,7 @@ Partial Public Class frmProperties
     Public Sub ValueDifference(ByVal Grid As DBDataGridView, ByVal rowc As Short, ByVal rowd As Short)
         ' Highlighting is skipped entirely when CompareCTRL returns more than 1. The cell keeps
         ' whatever colour it already had.
-        If AppState.Settings.ItemControllers(FormController.ActiveControl.windowindex).CompareCTRL() > 1 Then Exit Sub
+        If MelriZaCommonModule.ItemControllers(FormController.ActiveControl.windowindex).CompareCTRL() > 1 Then Exit Sub
 
         Try
             ' A null custom value counts as matching only when the stock cell holds an empty
@@ -262,7 +262,7 @@ Partial Public Class frmProperties
     End Sub
 
     Public Sub ComboDifference(ByVal Grid As DBDataGridView, ByVal rowc As Short, ByVal rowd As Short)
-        If AppState.Settings.ItemControllers(FormController.ActiveControl.windowindex).CompareCTRL() > 1 Then Exit Sub
+        If MelriZaCommonModule.ItemControllers(FormController.ActiveControl.windowindex).CompareCTRL() > 1 Then Exit Sub
 
         ' There is no null guard here. The callers always set both cells first from
         ' Items(...).ToString.
@@ -276,7 +276,7 @@ Partial Public Class frmProperties
 
     'COLOR DIFFERENCE
     Public Sub ColorDifference(ByVal Grid As DBDataGridView, ByVal rowc As Short, ByVal rowd As Short)
-        If AppState.Settings.ItemControllers(FormController.ActiveControl.windowindex).CompareCTRL() > 1 Then Exit Sub
+        If MelriZaCommonModule.ItemControllers(FormController.ActiveControl.windowindex).CompareCTRL() > 1 Then Exit Sub
 
         ' Color.Equals also compares whether a colour is named. A named colour and an ARGB colour
         ' of the same shade count as different.

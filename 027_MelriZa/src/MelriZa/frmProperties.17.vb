@@ -27,7 +27,7 @@ Partial Public Class frmProperties
         Dim int As Integer = 0
         ' This check comes before the guard flag is set, so leaving here never leaves
         ' _isValidating stuck at True.
-        If W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(FormController.ActiveControl.windowindex).GetNestingLevel() > 1 Then
+        If MelriZaCommonModule.ItemControllers(FormController.ActiveControl.windowindex).GetNestingLevel() > 1 Then
             Exit Sub
         End If
         ' A nested call returns at once while this one is running. After this point every exit
@@ -64,7 +64,7 @@ Partial Public Class frmProperties
                             ' 255 gives "0xFF". A type not listed here writes an empty string.
                             action = "*" & Trim(Str(FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex))
                         Case 1
-                            action = "0x" & Hex(FormController.ActiveControl.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).ReadOnlyAddressValue)
+                            action = "0x" & Hex(FormController.ActiveControl.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue)
                         Case 3
                             action = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
                     End Select
@@ -132,7 +132,7 @@ Partial Public Class frmProperties
                         Case 2
                             action = "*" & Trim(Str(FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex))
                         Case 1
-                            action = "0x" & Hex(FormController.ActiveControl.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).ReadOnlyAddressValue)
+                            action = "0x" & Hex(FormController.ActiveControl.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue)
                         Case 3
                             action = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
                     End Select
@@ -146,7 +146,7 @@ Partial Public Class frmProperties
                 ' The length must be between 1 and 1024. Anything outside that, including a failed
                 ' parse, is restored from CustomSize. campo_ok is not consulted.
                 If MaxCharNumber < 1 Or MaxCharNumber > 1024 Then
-                    Me._mainGrid.Rows(5).Cells(Me.ErrIndex).Value = Trim(Str(FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible)))
+                    Me._mainGrid.Rows(5).Cells(Me.ErrIndex).Value = Trim(Str(FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)))
                     GoTo hail
                 End If
 
@@ -235,9 +235,9 @@ Partial Public Class frmProperties
         ' The cell value is used directly as a Boolean. When it is set, the stored defaults
         ' overwrite both the control's custom fields and the grid cells.
         If Me._mainGrid.Rows(2).Cells(Me.ErrIndex).Value Then
-            FormController.ActiveControl.CustomTitle = FormController.ActiveControl.DtbTitle(W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel)
+            FormController.ActiveControl.CustomTitle = FormController.ActiveControl.DtbTitle(MelriZaCommonModule.ThresholdLevel)
             Me._mainGrid.Rows(8).Cells(Me.ErrIndex).Value = FormController.ActiveControl.CustomTitle
-            FormController.ActiveControl.CustomDescription = FormController.ActiveControl.DtbDescription(W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel)
+            FormController.ActiveControl.CustomDescription = FormController.ActiveControl.DtbDescription(MelriZaCommonModule.ThresholdLevel)
             Me._mainGrid.Rows(10).Cells(Me.ErrIndex).Value = FormController.ActiveControl.CustomDescription
             Me._scalingGrid.Rows(2).Cells(Me.ErrIndex).Value = NUM_to_STRINGA_decimali_significativi(FormController.ActiveControl.DtbScaling.G1, 10, ".")
             Me._scalingGrid.Rows(6).Cells(Me.ErrIndex).Value = NUM_to_STRINGA_decimali_significativi(FormController.ActiveControl.DtbScaling.G2, 10, ".")
@@ -258,13 +258,13 @@ Partial Public Class frmProperties
 
             ' Grids that are Nothing are skipped.
             If Not Me._appearanceGrid Is Nothing Then
-                FormController.ActiveControl.CustomTitleForeColor = W7kHE9rWcbWLx9JQ3mTM.AppState.PageWidth
+                FormController.ActiveControl.CustomTitleForeColor = MelriZaCommonModule.PageWidth
                 Me._appearanceGrid.Rows(7).Cells(Me.ErrIndex).Style.BackColor = GetNETColorFromInt(FormController.ActiveControl.CustomTitleForeColor)
-                FormController.ActiveControl.CustomTitleBackColor = W7kHE9rWcbWLx9JQ3mTM.AppState.PageHeight
+                FormController.ActiveControl.CustomTitleBackColor = MelriZaCommonModule.PageHeight
                 Me._appearanceGrid.Rows(9).Cells(Me.ErrIndex).Style.BackColor = GetNETColorFromInt(FormController.ActiveControl.CustomTitleBackColor)
-                FormController.ActiveControl.CustomValueForecolor = W7kHE9rWcbWLx9JQ3mTM.AppState.MarginLeft
+                FormController.ActiveControl.CustomValueForecolor = MelriZaCommonModule.MarginLeft
                 Me._appearanceGrid.Rows(3).Cells(Me.ErrIndex).Style.BackColor = GetNETColorFromInt(FormController.ActiveControl.CustomValueForecolor)
-                FormController.ActiveControl.CustomValueBackcolor = W7kHE9rWcbWLx9JQ3mTM.AppState.MarginTop
+                FormController.ActiveControl.CustomValueBackcolor = MelriZaCommonModule.MarginTop
                 Me._appearanceGrid.Rows(5).Cells(Me.ErrIndex).Style.BackColor = GetNETColorFromInt(FormController.ActiveControl.CustomValueBackcolor)
             End If
 

@@ -58,7 +58,7 @@ Partial Public Class frmProperties
                                     ' CurrentConfig and ColumnDefinitions(0) are the input to
                                     ' frmDeviceChannel, and the dialog's result is read back from
                                     ' them afterwards.
-                                    With AppState.CurrentConfig
+                                    With MelriZaCommonModule.CurrentConfig
                                         .GroupCode = CalibrationLoader.StoredText
                                         .GroupCount = CalibrationLoader.StoredCount
                                         ' PendingPath and OSTVersion are cleared here and again
@@ -72,15 +72,15 @@ Partial Public Class frmProperties
                                         ' ReDim without Preserve drops any earlier definitions,
                                         ' leaving one entry that holds the current channel
                                         ' selection.
-                                        ReDim AppState.ColumnDefinitions(0)
-                                        AppState.ColumnDefinitions(0).Reset()
+                                        ReDim MelriZaCommonModule.ColumnDefinitions(0)
+                                        MelriZaCommonModule.ColumnDefinitions(0).Reset()
 
                                         ' With more than one row no channel is preselected.
                                         ' Alignment -1 marks "no index".
-                                        If AppState.ItemControllers(DevIndex).GetRowCount() > 1 Then
+                                        If MelriZaCommonModule.ItemControllers(DevIndex).GetRowCount() > 1 Then
 
-                                            AppState.ColumnDefinitions(0).Name = ""
-                                            AppState.ColumnDefinitions(0).Alignment = -1
+                                            MelriZaCommonModule.ColumnDefinitions(0).Name = ""
+                                            MelriZaCommonModule.ColumnDefinitions(0).Alignment = -1
 
                                             .AddressType = False
                                             .ItCanAddressDescriptorAttribute = False
@@ -95,8 +95,8 @@ Partial Public Class frmProperties
                                                 Case TipoDisplayEnum.Condition, TipoDisplayEnum.DampedMachineAnalog, TipoDisplayEnum.MeasureMassAnalog, TipoDisplayEnum.UncompensatedMeasureMassAnalogCA
                                                     ' Salvataggio Channel Address and Size in definizione di disposizione (i)
 
-                                                    AppState.ColumnDefinitions(0).Name = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
-                                                    AppState.ColumnDefinitions(0).Alignment = FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex
+                                                    MelriZaCommonModule.ColumnDefinitions(0).Name = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
+                                                    MelriZaCommonModule.ColumnDefinitions(0).Alignment = FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex
 
                                                     .AddressType = True
                                                     .ItCanAddressDescriptorAttribute = False
@@ -105,39 +105,39 @@ Partial Public Class frmProperties
                                                 Case TipoDisplayEnum.BiVectorialDisplay
                                                     ' Salvataggio Calibrration Values Address and Size in definizione di disposizione (i)
 
-                                                    AppState.ColumnDefinitions(0).Name = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
-                                                    AppState.ColumnDefinitions(0).Alignment = FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex
+                                                    MelriZaCommonModule.ColumnDefinitions(0).Name = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
+                                                    MelriZaCommonModule.ColumnDefinitions(0).Alignment = FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex
 
                                                     .AddressType = True
                                                     .ItCanAddressDescriptorAttribute = True
-                                                    .SelectedDescriptor = AppState.FormStates(FormController.ActiveControl.windowindex).Base.Descriptor
+                                                    .SelectedDescriptor = MelriZaCommonModule.FormStates(FormController.ActiveControl.windowindex).Base.Descriptor
                                                     .SelectedAttributeName = "CalibrationValues"
 
                                                 Case TipoDisplayEnum.TridimensionalBiVectorialDisplay
 
-                                                    AppState.ColumnDefinitions(0).Name = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
-                                                    AppState.ColumnDefinitions(0).Alignment = FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex
+                                                    MelriZaCommonModule.ColumnDefinitions(0).Name = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
+                                                    MelriZaCommonModule.ColumnDefinitions(0).Alignment = FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex
 
                                                     .AddressType = True
                                                     .ItCanAddressDescriptorAttribute = True
-                                                    .SelectedDescriptor = AppState.FormStates(FormController.ActiveControl.windowindex).Base.Descriptor
+                                                    .SelectedDescriptor = MelriZaCommonModule.FormStates(FormController.ActiveControl.windowindex).Base.Descriptor
                                                     .SelectedAttributeName = "CalibrationCurves"
 
                                                 Case TipoDisplayEnum.TridimensionalMapDisplay
 
-                                                    AppState.ColumnDefinitions(0).Name = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
-                                                    AppState.ColumnDefinitions(0).Alignment = FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex
+                                                    MelriZaCommonModule.ColumnDefinitions(0).Name = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
+                                                    MelriZaCommonModule.ColumnDefinitions(0).Alignment = FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex
 
                                                     .AddressType = True
                                                     .ItCanAddressDescriptorAttribute = True
-                                                    .SelectedDescriptor = AppState.FormStates(FormController.ActiveControl.windowindex).Base.Descriptor
+                                                    .SelectedDescriptor = MelriZaCommonModule.FormStates(FormController.ActiveControl.windowindex).Base.Descriptor
                                                     .SelectedAttributeName = "CalibrationMaps"
 
                                                 ' Other display types preselect nothing, unless the
                                                 ' click is on row 3.
                                                 Case Else
-                                                    AppState.ColumnDefinitions(0).Name = ""
-                                                    AppState.ColumnDefinitions(0).Alignment = -1
+                                                    MelriZaCommonModule.ColumnDefinitions(0).Name = ""
+                                                    MelriZaCommonModule.ColumnDefinitions(0).Alignment = -1
 
                                                     .AddressType = False
                                                     .ItCanAddressDescriptorAttribute = False
@@ -156,7 +156,7 @@ Partial Public Class frmProperties
 
                                                             labeltext = _mainGrid.Rows(3).Cells(ValoreColonna).Value
                                                             If Not labeltext.StartsWith("*") And Not labeltext.StartsWith("0x") Then
-                                                                AppState.ColumnDefinitions(0).Name = labeltext
+                                                                MelriZaCommonModule.ColumnDefinitions(0).Name = labeltext
                                                             End If
                                                         Else
                                                             Dim labeltextAddress As String
@@ -168,8 +168,8 @@ Partial Public Class frmProperties
                                                             ' with an empty Name. Val stops at the first
                                                             ' non-digit, so "*abc" gives 0.
                                                             If labeltextAddress.StartsWith("*") Then
-                                                                AppState.ColumnDefinitions(0).Name = ""
-                                                                AppState.ColumnDefinitions(0).Alignment = Val(labeltextAddress.Replace("*", ""))
+                                                                MelriZaCommonModule.ColumnDefinitions(0).Name = ""
+                                                                MelriZaCommonModule.ColumnDefinitions(0).Alignment = Val(labeltextAddress.Replace("*", ""))
                                                             End If
                                                         End If
                                                     End If
@@ -183,8 +183,8 @@ Partial Public Class frmProperties
 
                                     ' These snapshots are compared after the dialog to decide
                                     ' whether anything changed.
-                                    Dim vecchio As String = AppState.CurrentConfig.DeviceGroupName
-                                    Dim vecchioNome As String = AppState.ColumnDefinitions(0).Name
+                                    Dim vecchio As String = MelriZaCommonModule.CurrentConfig.DeviceGroupName
+                                    Dim vecchioNome As String = MelriZaCommonModule.ColumnDefinitions(0).Name
                                     DisabilitaTimer()
 
                                     ' Frozen is restored to its previous value, not to False, so a
@@ -194,7 +194,7 @@ Partial Public Class frmProperties
 
                                     AppContext.AppContext.Frozen = True
 
-                                    AppState.RetryCount = FormController.ActiveControl.windowindex
+                                    MelriZaCommonModule.RetryCount = FormController.ActiveControl.windowindex
                                     AppGateway.Forms.frmDeviceChannel.ShowDialog(Me)
                                     AppContext.AppContext.Frozen = myfroz
                                     AbilitaTimer()
@@ -204,7 +204,7 @@ Partial Public Class frmProperties
                                     ' Otherwise a change is either a different group, compared
                                     ' ignoring case, or a different channel name, compared with
                                     ' StrComp.
-                                    If AppState.CurrentConfig.DeviceGroupName <> "" And (UCase(AppState.CurrentConfig.DeviceGroupName) <> UCase(vecchio) Or StrComp(AppState.ColumnDefinitions(0).Name, vecchioNome) <> 0) Then
+                                    If MelriZaCommonModule.CurrentConfig.DeviceGroupName <> "" And (UCase(MelriZaCommonModule.CurrentConfig.DeviceGroupName) <> UCase(vecchio) Or StrComp(MelriZaCommonModule.ColumnDefinitions(0).Name, vecchioNome) <> 0) Then
 
                                         _hasChanges = True
 
@@ -217,13 +217,13 @@ Partial Public Class frmProperties
                                         newgroupName = ""
                                         newDeviceBaseName = ""
                                         newDeviceDescription = ""
-                                        AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(AppState.CurrentConfig.UnknowPath, newgroupName, newDeviceBaseName, newDeviceDescription)
+                                        AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(MelriZaCommonModule.CurrentConfig.UnknowPath, newgroupName, newDeviceBaseName, newDeviceDescription)
 
                                         FormController.ActiveControl.DbMis_set(newgroupName, newDeviceBaseName, newDeviceDescription)
 
                                         ' Only a change of group reloads the device data. A change
                                         ' of channel alone skips this block.
-                                        If UCase(AppState.CurrentConfig.DeviceGroupName) <> UCase(vecchio) Then
+                                        If UCase(MelriZaCommonModule.CurrentConfig.DeviceGroupName) <> UCase(vecchio) Then
                                             Dim filemis As String = ""
                                             Dim copyclidatabaseasim As System.Data.DataSet = New System.Data.DataSet
                                             Dim refreshDevice As Boolean
@@ -233,7 +233,7 @@ Partial Public Class frmProperties
                                             ' if the read succeeds.
                                             If AppContext.AppContext.DeviceCatalog.MyReadXML_device_MACRO(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteInterface, AppContext.AppContext.AlterDeviceMode, copyclidatabaseasim, FormController.ActiveControl.DbMisCompleto_get(), False, 0, False, False, 0, 0, True, refreshDevice, False, False) Then
 
-                                                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.ListElaboratori(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, AppState.IsGridVisible, False, True, True, copyclidatabaseasim, refreshDevice, FormController.ActiveControl.DbMisCompleto_get(), filemis)
+                                                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.ListElaboratori(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, False, True, True, copyclidatabaseasim, refreshDevice, FormController.ActiveControl.DbMisCompleto_get(), filemis)
 
                                                 FormController.ActiveControl.DbMisBasePuro_set(filemis)
 
@@ -296,22 +296,22 @@ Partial Public Class frmProperties
                                         ' The chosen channel is written back to the control only
                                         ' when the controller has exactly one row, the same case
                                         ' in which it was preselected above.
-                                        If AppState.ItemControllers(DevIndex).GetRowCount() = 1 Then
+                                        If MelriZaCommonModule.ItemControllers(DevIndex).GetRowCount() = 1 Then
 
                                             Select Case FormController.ActiveControl.tipo
 
                                                 Case TipoDisplayEnum.Condition, TipoDisplayEnum.DampedMachineAnalog, TipoDisplayEnum.MeasureMassAnalog, TipoDisplayEnum.UncompensatedMeasureMassAnalogCA, TipoDisplayEnum.BiVectorialDisplay, TipoDisplayEnum.TridimensionalBiVectorialDisplay, TipoDisplayEnum.TridimensionalMapDisplay
 
                                                     ' Salvataggio Channel Address and Size in definizione di disposizione (i)
-                                                    FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName = AppState.ColumnDefinitions(0).Name
-                                                    FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex = AppState.ColumnDefinitions(0).Alignment
+                                                    FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName = MelriZaCommonModule.ColumnDefinitions(0).Name
+                                                    FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex = MelriZaCommonModule.ColumnDefinitions(0).Alignment
 
                                                     ' DtbChannelIndex is kept equal to the static table
                                                     ' index that was just set.
-                                                    FormController.ActiveControl.DtbChannelIndex = AppState.ColumnDefinitions(0).Alignment
+                                                    FormController.ActiveControl.DtbChannelIndex = MelriZaCommonModule.ColumnDefinitions(0).Alignment
 
                                                     ' Visto che non c'è LinkedDb Rigeneriamo l'AlternateDb
-                                                    AppState.ItemControllers(DevIndex).GetAlternateDbFromLinkedDb(FormController.ActiveControl)
+                                                    MelriZaCommonModule.ItemControllers(DevIndex).GetAlternateDbFromLinkedDb(FormController.ActiveControl)
 
                                                     Aggiorna_interfaccia_properties_da_controdamodificare(DevIndex, False)
                                                     ' DampedMachineAnalog also reloads its correction
@@ -332,9 +332,9 @@ Partial Public Class frmProperties
                                                             ' the next click. Str(12) gives " 12" with a leading
                                                             ' sign space, and Trim removes it, so the result is
                                                             ' "*12".
-                                                            nomeale = "*" & Trim(Str(AppState.ColumnDefinitions(0).Alignment))
+                                                            nomeale = "*" & Trim(Str(MelriZaCommonModule.ColumnDefinitions(0).Alignment))
                                                         Else
-                                                            nomeale = AppState.ColumnDefinitions(0).Name
+                                                            nomeale = MelriZaCommonModule.ColumnDefinitions(0).Name
                                                         End If
 
                                                         FormController.ActiveControl.CustomTitle = nomeale
@@ -343,7 +343,7 @@ Partial Public Class frmProperties
                                                             ' On ElfOriented devices the selected Offset becomes
                                                             ' the custom size for the current IsGridVisible
                                                             ' state.
-                                                            FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible) = AppState.ColumnDefinitions(0).Offset
+                                                            FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = MelriZaCommonModule.ColumnDefinitions(0).Offset
                                                         End If
 
                                                         Aggiorna_interfaccia_properties_da_controdamodificare(DevIndex, False)
@@ -357,7 +357,7 @@ Partial Public Class frmProperties
                                         ' extension.
                                         _mainGrid.Rows(0).Cells(ValoreColonna).Value = IO.Path.GetFileNameWithoutExtension(FormController.ActiveControl.DbMisBase_get())
 
-                                        If AppState.CurrentConfig.AddressType Then
+                                        If MelriZaCommonModule.CurrentConfig.AddressType Then
                                             ' Custom address and size or custom title
                                             If Riga = 3 Then
                                                 ' Value and Tag both hold the title, so the next row
@@ -382,16 +382,16 @@ Partial Public Class frmProperties
                                         End If
 
                                         ' These three steps run only after a detected change.
-                                        AppState.ItemControllers(DevIndex).SalvaOst(True)
-                                        AppState.ItemControllers(DevIndex).RivisualizzaDisposizione(1, False)
+                                        MelriZaCommonModule.ItemControllers(DevIndex).SalvaOst(True)
+                                        MelriZaCommonModule.ItemControllers(DevIndex).RivisualizzaDisposizione(1, False)
                                         Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
 
                                     End If
 
                                     ' Cleared on every path, whether or not the dialog changed
                                     ' anything.
-                                    AppState.CurrentConfig.PendingPath = ""
-                                    AppState.CurrentConfig.OSTVersion = 0
+                                    MelriZaCommonModule.CurrentConfig.PendingPath = ""
+                                    MelriZaCommonModule.CurrentConfig.OSTVersion = 0
 
                             End Select
 
@@ -501,7 +501,7 @@ Partial Public Class frmProperties
 
                                         ' The dialog title suffix has the form " (database name,
                                         ' factory name)".
-                                        testodelform = " (" & System.IO.Path.GetFileNameWithoutExtension(AppState.FormStates(CalibrationTools.GetActiveWindowIndex()).DatabaseName) & ", " & FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName & ")"
+                                        testodelform = " (" & System.IO.Path.GetFileNameWithoutExtension(MelriZaCommonModule.FormStates(CalibrationTools.GetActiveWindowIndex()).DatabaseName) & ", " & FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName & ")"
 
                                         Dim AltrofrmDescriptorType As New frmDescriptorType(testodelform, 1)
 

@@ -26,22 +26,22 @@ Partial Public Class frmProperties
         Dim contenitore As TabPage
         Dim s As String
         ' One bold font instance is shared by the emphasised rows of every page. Its size follows
-        ' AppState.ZoomFactor, like the grid fonts.
-        Dim stile As New Font(Control.DefaultFont.Name, GetCustomFontSize(AppState.ZoomFactor), System.Drawing.FontStyle.Bold)
+        ' MelriZaCommonModule.ZoomFactor, like the grid fonts.
+        Dim stile As New Font(Control.DefaultFont.Name, GetCustomFontSize(MelriZaCommonModule.ZoomFactor), System.Drawing.FontStyle.Bold)
         Dim indice As Integer
 
         ' Runs before any page is added. Pages are then always added in the same order: main,
         ' scaling, look, LED, gauge, pot, command, custom sliders.
         EliminaContenitoriProperty()
 
-        ' The index selects the AppState.FormStates entry that controls whether each grid is
+        ' The index selects the MelriZaCommonModule.FormStates entry that controls whether each grid is
         ' enabled. A negative value skips every Enabled assignment below.
         indice = CalibrationTools.GetActiveWindowIndex()
 
         If MainSettingsflag = True Then
 
             _mainGrid = New DBDataGridView
-            _mainGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(AppState.ZoomFactor))
+            _mainGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
 
             ' CurrentCellDirtyStateChanged fires as soon as a cell's content changes, before the
             ' edit is committed. A checkbox or combo change is seen here without waiting for the
@@ -196,7 +196,7 @@ Partial Public Class frmProperties
                 ' when editing is not allowed. When indice is below zero this block is skipped and
                 ' the grid keeps the Enabled value it started with. The same condition is repeated
                 ' for every grid below and must stay the same in each.
-                _mainGrid.Enabled = AppState.FormStates(indice).Modifica_Abilitata And FormController.ActiveControl.CondizioneRispettoADatabase <> 2
+                _mainGrid.Enabled = MelriZaCommonModule.FormStates(indice).Modifica_Abilitata And FormController.ActiveControl.CondizioneRispettoADatabase <> 2
             End If
 
             ' The constructor argument only sets Text, which the translated label replaces below.
@@ -214,7 +214,7 @@ Partial Public Class frmProperties
         If scalingflag = True Then
 
             _scalingGrid = New DBDataGridView
-            _scalingGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(AppState.ZoomFactor))
+            _scalingGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
             AddHandler _scalingGrid.CurrentCellDirtyStateChanged, AddressOf EmitSelectCell
             _scalingGrid.Name = "ScalingGrid"
             _scalingGrid.Columns.Add("PropertyS", Trim(AppContext.GetMenuItem("frmProp", "COL_PROP", Nothing)))
@@ -357,7 +357,7 @@ Partial Public Class frmProperties
 
 
             If indice > -1 Then
-                _scalingGrid.Enabled = AppState.FormStates(indice).Modifica_Abilitata And FormController.ActiveControl.CondizioneRispettoADatabase <> 2
+                _scalingGrid.Enabled = MelriZaCommonModule.FormStates(indice).Modifica_Abilitata And FormController.ActiveControl.CondizioneRispettoADatabase <> 2
             End If
 
 
@@ -376,7 +376,7 @@ Partial Public Class frmProperties
 
             _appearanceGrid = New DBDataGridView
 
-            _appearanceGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(AppState.ZoomFactor))
+            _appearanceGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
 
             'Tabella parametri
             AddHandler _appearanceGrid.CurrentCellDirtyStateChanged, AddressOf EmitSelectCell
@@ -534,7 +534,7 @@ Partial Public Class frmProperties
 
 
             If indice > -1 Then
-                _appearanceGrid.Enabled = AppState.FormStates(indice).Modifica_Abilitata And FormController.ActiveControl.CondizioneRispettoADatabase <> 2
+                _appearanceGrid.Enabled = MelriZaCommonModule.FormStates(indice).Modifica_Abilitata And FormController.ActiveControl.CondizioneRispettoADatabase <> 2
             End If
 
             contenitore = New TabPage("Look")
@@ -551,7 +551,7 @@ Partial Public Class frmProperties
         If ledflag = True Then
 
             _ledGrid = New DBDataGridView
-            _ledGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(AppState.ZoomFactor))
+            _ledGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
             AddHandler _ledGrid.CurrentCellDirtyStateChanged, AddressOf EmitSelectCell
             _ledGrid.Name = "LedGrid"
             _ledGrid.Columns.Add("PropertyLed", Trim(AppContext.GetMenuItem("frmProp", "COL_PROP", Nothing)))
@@ -651,7 +651,7 @@ Partial Public Class frmProperties
             _ledGrid.Rows.Item(7).Visible = False
 
             If indice > -1 Then
-                _ledGrid.Enabled = AppState.FormStates(indice).Modifica_Abilitata And FormController.ActiveControl.CondizioneRispettoADatabase <> 2
+                _ledGrid.Enabled = MelriZaCommonModule.FormStates(indice).Modifica_Abilitata And FormController.ActiveControl.CondizioneRispettoADatabase <> 2
             End If
 
             contenitore = New TabPage("Led")
@@ -668,7 +668,7 @@ Partial Public Class frmProperties
         If gaugeflag = True Then
 
             _limitsGrid = New DBDataGridView
-            _limitsGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(AppState.ZoomFactor))
+            _limitsGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
             AddHandler _limitsGrid.CurrentCellDirtyStateChanged, AddressOf EmitSelectCell
             _limitsGrid.Name = "GaugeGrid"
             _limitsGrid.Columns.Add("PropertyGauge", Trim(AppContext.GetMenuItem("frmProp", "COL_PROP", Nothing)))
@@ -764,7 +764,7 @@ Partial Public Class frmProperties
 
 
             If indice > -1 Then
-                _limitsGrid.Enabled = AppState.FormStates(indice).Modifica_Abilitata And FormController.ActiveControl.CondizioneRispettoADatabase <> 2
+                _limitsGrid.Enabled = MelriZaCommonModule.FormStates(indice).Modifica_Abilitata And FormController.ActiveControl.CondizioneRispettoADatabase <> 2
             End If
 
             contenitore = New TabPage("Gauge")
@@ -781,7 +781,7 @@ Partial Public Class frmProperties
         If potflag = True Then
 
             _potGrid = New DBDataGridView
-            _potGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(AppState.ZoomFactor))
+            _potGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
 
             AddHandler _potGrid.CurrentCellDirtyStateChanged, AddressOf EmitSelectCell
             _potGrid.Name = "PotGrid"
@@ -938,7 +938,7 @@ Partial Public Class frmProperties
             stringa = ""
             ' Keys are built as LISTCORRTDTB0, LISTCORRTDTB1 and so on. Format(ord, "#0") adds no
             ' padding, so ord 10 gives LISTCORRTDTB10.
-            stringa = EvneZa.GetMenuItem(AppContext.LinguaggioRM, "frmProp", AppState.OperatorName, "LISTCORRTDTB" & Format(ord, "#0"), "", Nothing, continua)
+            stringa = EvneZa.GetMenuItem(AppContext.LinguaggioRM, "frmProp", MelriZaCommonModule.OperatorName, "LISTCORRTDTB" & Format(ord, "#0"), "", Nothing, continua)
             ' The loop ends only when the lookup leaves continua False, so the list length comes
             ' from how many consecutive keys exist, not from a fixed count. A gap in the numbering
             ' ends the list at the gap.
@@ -946,7 +946,7 @@ Partial Public Class frmProperties
                 comboItems.Items.Add(stringa)
                 ' ord is a Byte, so a 256th entry would overflow and throw OverflowException.
                 ord = ord + 1
-                stringa = EvneZa.GetMenuItem(AppContext.LinguaggioRM, "frmProp", AppState.OperatorName, "LISTCORRTDTB" & Format(ord, "#0"), "", Nothing, continua)
+                stringa = EvneZa.GetMenuItem(AppContext.LinguaggioRM, "frmProp", MelriZaCommonModule.OperatorName, "LISTCORRTDTB" & Format(ord, "#0"), "", Nothing, continua)
             Loop
 
 
@@ -962,7 +962,7 @@ Partial Public Class frmProperties
 
 
             If indice > -1 Then
-                _potGrid.Enabled = AppState.FormStates(indice).Modifica_Abilitata And FormController.ActiveControl.CondizioneRispettoADatabase <> 2
+                _potGrid.Enabled = MelriZaCommonModule.FormStates(indice).Modifica_Abilitata And FormController.ActiveControl.CondizioneRispettoADatabase <> 2
             End If
 
             contenitore = New TabPage("Pot")
@@ -979,7 +979,7 @@ Partial Public Class frmProperties
         If commandFlag = True Then
 
             _commandGrid = New DBDataGridView
-            _commandGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(AppState.ZoomFactor))
+            _commandGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
 
             AddHandler _commandGrid.CurrentCellDirtyStateChanged, AddressOf EmitSelectCell
             _commandGrid.Name = "CommandGrid"
@@ -1089,7 +1089,7 @@ Partial Public Class frmProperties
             _commandGrid.Rows.Item(6).Visible = False
 
             If indice > -1 Then
-                _commandGrid.Enabled = AppState.FormStates(indice).Modifica_Abilitata And FormController.ActiveControl.CondizioneRispettoADatabase <> 2
+                _commandGrid.Enabled = MelriZaCommonModule.FormStates(indice).Modifica_Abilitata And FormController.ActiveControl.CondizioneRispettoADatabase <> 2
             End If
 
             contenitore = New TabPage("CommandP")
@@ -1106,7 +1106,7 @@ Partial Public Class frmProperties
 
             _sliderGrid = New DBDataGridView
 
-            _sliderGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(AppState.ZoomFactor))
+            _sliderGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
 
             AddHandler _sliderGrid.CurrentCellDirtyStateChanged, AddressOf EmitSelectCell
             _sliderGrid.Name = "CustomSliderSettingsGrid"
@@ -1163,7 +1163,7 @@ Partial Public Class frmProperties
 
 
             If indice > -1 Then
-                _sliderGrid.Enabled = AppState.FormStates(indice).Modifica_Abilitata And FormController.ActiveControl.CondizioneRispettoADatabase <> 2
+                _sliderGrid.Enabled = MelriZaCommonModule.FormStates(indice).Modifica_Abilitata And FormController.ActiveControl.CondizioneRispettoADatabase <> 2
             End If
 
             contenitore = New TabPage("CustomSliderSettingsP")

@@ -14,7 +14,7 @@ Partial Public Class frmProperties
 
     ''' <summary>
     ''' This reads the property grids and applies their values to FormController.ActiveControl
-    ''' according to its tipo. The finestra argument selects the entry in AppState.ItemControllers
+    ''' according to its tipo. The finestra argument selects the entry in MelriZaCommonModule.ItemControllers
     ''' whose edit mode gates the channel and title fields. It does nothing when no element is
     ''' active.
     ''' </summary>
@@ -33,7 +33,7 @@ Partial Public Class frmProperties
         End If
         _isSaved = True
 
-        Dim fonttemp As Font = New Font(Control.DefaultFont.Name, CalneZa.GetCustomFontSize(AppState.ZoomFactor), System.Drawing.FontStyle.Bold)
+        Dim fonttemp As Font = New Font(Control.DefaultFont.Name, CalneZa.GetCustomFontSize(MelriZaCommonModule.ZoomFactor), System.Drawing.FontStyle.Bold)
 
         Dim valchangesignaling As Short = 0 'SERVE PER DETERMINARE SE C'è UN CAMBIAMENTO NELLA FINESTRA PRIMA DI SALVARE
         'a seconda della tipologia di elemento
@@ -48,7 +48,7 @@ Partial Public Class frmProperties
                 Verifica_Dtb()
                 ' Channel, alignment, title and description are read only in edit mode 1. In any
                 ' other mode those rows are ignored.
-                If AppState.ItemControllers(finestra).GetEditMode() = 1 Then
+                If MelriZaCommonModule.ItemControllers(finestra).GetEditMode() = 1 Then
                     Verifica_Channel()
                     Verifica_AlignDb()
 
@@ -138,7 +138,7 @@ Partial Public Class frmProperties
                     Select Case calcolatoconversiondisplaycustom
                         Case temptipo.valHexadecimal, temptipo.valDecimal, temptipo.valBinary, temptipo.valBitmapped
                             FormController.ActiveControl.CustomFormat = DeterminaFormatDefaultCanale(FormController.ActiveControl.DtbELFVarType, (FormController.ActiveControl.CustomConversionANDType), _
-                                                                 MinOfInt(MaxOfInt(FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible), FormController.ActiveControl.DtbNByte), 8))
+                                                                 MinOfInt(MaxOfInt(FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), FormController.ActiveControl.DtbNByte), 8))
 
                             ' The derived format is written back to row 12 so that the grid and
                             ' the control stay in step.
@@ -245,7 +245,7 @@ Partial Public Class frmProperties
                 Verifica_TitleForeColor()
                 Verifica_TitleBackColor()
 
-                If AppState.ItemControllers(finestra).GetEditMode() = 1 Then
+                If MelriZaCommonModule.ItemControllers(finestra).GetEditMode() = 1 Then
                     Verifica_Channel()
                     Verifica_AlignDb()
                     Verifica_CustomTitle()
@@ -525,7 +525,7 @@ Partial Public Class frmProperties
 
                 Verifica_Dtb()
 
-                If AppState.ItemControllers(finestra).GetEditMode() = 1 Then
+                If MelriZaCommonModule.ItemControllers(finestra).GetEditMode() = 1 Then
                     Verifica_Channel()
                     Verifica_AlignDb()
                     Verifica_CustomTitle()
@@ -706,7 +706,7 @@ Partial Public Class frmProperties
 
                 Verifica_Dtb()
 
-                If AppState.ItemControllers(finestra).GetEditMode() = 1 Then
+                If MelriZaCommonModule.ItemControllers(finestra).GetEditMode() = 1 Then
                     Verifica_Channel()
                     Verifica_AlignDb()
 
@@ -827,8 +827,8 @@ Partial Public Class frmProperties
                 ' before the Ingtobin_X calls below, which receive the control only after the
                 ' sizes are set.
                 If AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get).ElfOriented Then
-                    FormController.ActiveControl.VarAddressAndSize.VarSource.VariableDesignedSize(AppState.IsGridVisible) = FormController.ActiveControl.DtbNByte
-                    FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible) = FormController.ActiveControl.DtbNByte
+                    FormController.ActiveControl.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible) = FormController.ActiveControl.DtbNByte
+                    FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = FormController.ActiveControl.DtbNByte
                 End If
 
                 If EnabledRow(_customControlGrid, 3) Then
@@ -948,7 +948,7 @@ Partial Public Class frmProperties
             Case temptipo.Chart, temptipo.ChartBar, temptipo.ChartTrend
 
                 Verifica_Dtb()
-                If AppState.ItemControllers(finestra).GetEditMode() = 1 Then
+                If MelriZaCommonModule.ItemControllers(finestra).GetEditMode() = 1 Then
                     Verifica_Channel()
                 End If
 

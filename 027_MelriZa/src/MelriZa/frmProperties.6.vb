@@ -34,17 +34,17 @@ Partial Public Class frmProperties
         Dim update As Boolean = False
         If _hasChanges Then
 
-            For Each MyCwc As CtrlWinClass In AppState.ControlCache(finestra).Values
+            For Each MyCwc As CtrlWinClass In MelriZaCommonModule.ControlCache(finestra).Values
                 If MyCwc.Selected Then
 
                     ' The undo state is pushed before any property is written, so undo restores
                     ' the pre-edit values. It is paired with PushRedoState after
                     ' ApplyDeviceChanges.
-                    AppState.ItemControllers(finestra).PushUndoState(MyCwc)
+                    MelriZaCommonModule.ItemControllers(finestra).PushUndoState(MyCwc)
 
                     ' Each shared field is copied only when its ClickableSlots, RowVisibility or
                     ' ColumnVisibility entry is False and the edited value differs from the clone.
-                    If AppState.ItemControllers(finestra).CountSelected() >= 1 Then
+                    If MelriZaCommonModule.ItemControllers(finestra).CountSelected() >= 1 Then
 
                         ' The complete device string is split by the catalog into main device,
                         ' base form and complete form before being stored. The pure base value is
@@ -84,7 +84,7 @@ Partial Public Class frmProperties
                     ' multi-selection therefore never gives several elements the same variable
                     ' address or title. The shared appearance fields above still reach every
                     ' selected element.
-                    If AppState.ItemControllers(finestra).CountSelected() = 1 Then
+                    If MelriZaCommonModule.ItemControllers(finestra).CountSelected() = 1 Then
 
                         ' This check compares against the element itself, not the clone. So the
                         ' address is copied whenever it differs from the element's, even if it was
@@ -129,11 +129,11 @@ Partial Public Class frmProperties
                         If FormController.ActiveControl.StoreDescriptorName <> _clonedControl.StoreDescriptorName Then MyCwc.StoreDescriptorName = FormController.ActiveControl.StoreDescriptorName
                         If FormController.ActiveControl.CorrectionTypeDaDDBReadOnly <> _clonedControl.CorrectionTypeDaDDBReadOnly Then MyCwc.CorrectionTypeDaDDBReadOnly = FormController.ActiveControl.CorrectionTypeDaDDBReadOnly
                         ' The address, designed size and custom size are indexed by
-                        ' AppState.IsGridVisible. Only the variant for the current grid state is
+                        ' MelriZaCommonModule.IsGridVisible. Only the variant for the current grid state is
                         ' compared and copied.
-                        If FormController.ActiveControl.VarAddressAndSize.VarSource.FullAddressProperty(AppState.IsGridVisible).ReadOnlyAddressValue() <> _clonedControl.VarAddressAndSize.VarSource.FullAddressProperty(AppState.IsGridVisible).ReadOnlyAddressValue() Then MyCwc.VarAddressAndSize.VarSource.FullAddressProperty(AppState.IsGridVisible) = FormController.ActiveControl.VarAddressAndSize.VarSource.FullAddressProperty(AppState.IsGridVisible)
-                        If FormController.ActiveControl.VarAddressAndSize.VarSource.VariableDesignedSize(AppState.IsGridVisible) <> _clonedControl.VarAddressAndSize.VarSource.VariableDesignedSize(AppState.IsGridVisible) Then MyCwc.VarAddressAndSize.VarSource.VariableDesignedSize(AppState.IsGridVisible) = FormController.ActiveControl.VarAddressAndSize.VarSource.VariableDesignedSize(AppState.IsGridVisible)
-                        If FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible) <> _clonedControl.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible) Then MyCwc.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible) = FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible)
+                        If FormController.ActiveControl.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue() <> _clonedControl.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue() Then MyCwc.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible) = FormController.ActiveControl.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible)
+                        If FormController.ActiveControl.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible) <> _clonedControl.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible) Then MyCwc.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible) = FormController.ActiveControl.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible)
+                        If FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) <> _clonedControl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) Then MyCwc.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)
                         If FormController.ActiveControl.CommandEnabled <> _clonedControl.CommandEnabled Then MyCwc.CommandEnabled = FormController.ActiveControl.CommandEnabled
                         If FormController.ActiveControl.CommandValue_ON <> _clonedControl.CommandValue_ON Then MyCwc.CommandValue_ON = FormController.ActiveControl.CommandValue_ON
                         If FormController.ActiveControl.CommandValue_OFF <> _clonedControl.CommandValue_OFF Then MyCwc.CommandValue_OFF = FormController.ActiveControl.CommandValue_OFF
@@ -171,8 +171,8 @@ Partial Public Class frmProperties
                     ' table is read again. Afterwards the element's CorrectionTypeDaDDBReadOnly is
                     ' copied back to the editor.
                     If MyCwc.tipo = 6 Then
-                        AppState.ItemControllers(MyCwc.windowindex).RefreshView()
-                        Dim potenziometro As Controllo_tipo_potenziometro = AppState.ItemControllers(finestra).FindPotentiometer(MyCwc.MyKeyInCollection, False)
+                        MelriZaCommonModule.ItemControllers(MyCwc.windowindex).RefreshView()
+                        Dim potenziometro As Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(finestra).FindPotentiometer(MyCwc.MyKeyInCollection, False)
                         potenziometro.tabellaCollegatacaricataCorrettamente = False
                         CalibrationTableTools.LoadLinkedTable(False, MyCwc, 1100, False, False)
                         FormController.ActiveControl.CorrectionTypeDaDDBReadOnly = MyCwc.CorrectionTypeDaDDBReadOnly
@@ -180,9 +180,9 @@ Partial Public Class frmProperties
 
                     ' ApplyDeviceChanges runs before PushRedoState, so the redo state records the
                     ' element after its devices were updated.
-                    AppState.ItemControllers(finestra).ApplyDeviceChanges(True, MyCwc, -1, False, True, False)
-                    AppState.ItemControllers(finestra).PushRedoState(MyCwc)
-                    AppState.ItemControllers(finestra).Modified(True)
+                    MelriZaCommonModule.ItemControllers(finestra).ApplyDeviceChanges(True, MyCwc, -1, False, True, False)
+                    MelriZaCommonModule.ItemControllers(finestra).PushRedoState(MyCwc)
+                    MelriZaCommonModule.ItemControllers(finestra).Modified(True)
 
                     ' Set when at least one selected element was processed, so the selection is
                     ' refreshed once after the loop instead of per element.
@@ -196,14 +196,14 @@ Partial Public Class frmProperties
 
 
         ' The steps after this one run on every call, including when nothing was changed.
-        If update Then AppState.ItemControllers(finestra).RefreshSelection(1, False)
+        If update Then MelriZaCommonModule.ItemControllers(finestra).RefreshSelection(1, False)
 
         CalibrationTools.UpdateCommunicationEnabled(finestra)
         CalibrationTools.RefreshWindowControls(finestra)
 
-        AppState.ItemControllers(finestra).UpdateLayout()
+        MelriZaCommonModule.ItemControllers(finestra).UpdateLayout()
         ' Devices are reset using the editor's pure base value, not that of any single element.
-        AppState.ItemControllers(finestra).ResetDevices(FormController.ActiveControl.DbMisBasePuro_get(), False)
+        MelriZaCommonModule.ItemControllers(finestra).ResetDevices(FormController.ActiveControl.DbMisBasePuro_get(), False)
 
         KnobController.HandleKnobLinkState()
         CalibrationTools.RefreshUpdatableState()

@@ -42,9 +42,9 @@ Partial Public Class frmProperties
                 ' Only switching alignment on copies the database values into the custom fields
                 ' and grids. Switching it off changes just the flag.
                 If BVAR_DBAlignEna Then
-                    FormController.ActiveControl.CustomTitle = FormController.ActiveControl.DtbTitle(GlobalObj.ThresholdLevel)
+                    FormController.ActiveControl.CustomTitle = FormController.ActiveControl.DtbTitle(MelriZaCommonModule.ThresholdLevel)
                     _mainGrid.Rows(8).Cells(ColumnDB).Value = FormController.ActiveControl.CustomTitle
-                    FormController.ActiveControl.CustomDescription = FormController.ActiveControl.DtbDescription(GlobalObj.ThresholdLevel)
+                    FormController.ActiveControl.CustomDescription = FormController.ActiveControl.DtbDescription(MelriZaCommonModule.ThresholdLevel)
                     _mainGrid.Rows(10).Cells(ColumnDB).Value = FormController.ActiveControl.CustomDescription
                     _scalingGrid.Rows(2).Cells(ColumnDB).Value = NUM_to_STRINGA_decimali_significativi(FormController.ActiveControl.DtbScaling.G1, 10, ".")
                     _scalingGrid.Rows(6).Cells(ColumnDB).Value = NUM_to_STRINGA_decimali_significativi(FormController.ActiveControl.DtbScaling.G2, 10, ".")
@@ -61,15 +61,15 @@ Partial Public Class frmProperties
                     _scalingGrid.Rows(14).Cells(ColumnDB).Value = FormController.ActiveControl.DtbAuxiliaryText
                     If Not _appearanceGrid Is Nothing Then
                         ' titolo font color
-                        FormController.ActiveControl.CustomTitleForeColor = GlobalObj.PageWidth
+                        FormController.ActiveControl.CustomTitleForeColor = MelriZaCommonModule.PageWidth
                         _appearanceGrid.Rows(7).Cells(ColumnDB).Style.BackColor = GetNETColorFromInt(FormController.ActiveControl.CustomTitleForeColor)
                         ' titolo background color
-                        FormController.ActiveControl.CustomTitleBackColor = GlobalObj.PageHeight
+                        FormController.ActiveControl.CustomTitleBackColor = MelriZaCommonModule.PageHeight
                         _appearanceGrid.Rows(9).Cells(ColumnDB).Style.BackColor = GetNETColorFromInt(FormController.ActiveControl.CustomTitleBackColor)
                         ' valori field color
-                        FormController.ActiveControl.CustomValueForecolor = GlobalObj.MarginLeft
+                        FormController.ActiveControl.CustomValueForecolor = MelriZaCommonModule.MarginLeft
                         _appearanceGrid.Rows(3).Cells(ColumnDB).Style.BackColor = GetNETColorFromInt(FormController.ActiveControl.CustomValueForecolor)
-                        FormController.ActiveControl.CustomValueBackcolor = GlobalObj.MarginTop
+                        FormController.ActiveControl.CustomValueBackcolor = MelriZaCommonModule.MarginTop
                         _appearanceGrid.Rows(5).Cells(ColumnDB).Style.BackColor = GetNETColorFromInt(FormController.ActiveControl.CustomValueBackcolor)
                     End If
                     If Not DataGridViewPot Is Nothing Then
@@ -213,7 +213,7 @@ Partial Public Class frmProperties
         Dim MyTipo As String
         Dim Nbyte As Integer
         MyTipo = _mainGrid.Rows(3).Cells(ColumnDB).Value
-        Nbyte = FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(GlobalObj.IsGridVisible)
+        Nbyte = FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)
         Dim Nbytecustom As Integer
         Nbytecustom = _mainGrid.Rows(4).Cells(ColumnDB).Value
         Dim VarAddresscustom As MyVarAddressAndSize
@@ -224,10 +224,10 @@ Partial Public Class frmProperties
         ' comparison below.
         CtrlAppoggio = FormController.ActiveControl.Clone
         ' The new address is derived from the type text in row 3.
-        CtrlAppoggio.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.ComMng(0).ECTCommObj, CtrlAppoggio.DbMisBasePuro, GlobalObj.IsGridVisible, MyTipo, 0)
-        If CtrlAppoggio.VarAddressAndSize.VarSource.FullAddressProperty(GlobalObj.IsGridVisible).ReadOnlyAddressValue <> FormController.ActiveControl.VarAddressAndSize.VarSource.FullAddressProperty(GlobalObj.IsGridVisible).ReadOnlyAddressValue Then
+        CtrlAppoggio.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.ComMng(0).ECTCommObj, CtrlAppoggio.DbMisBasePuro, MelriZaCommonModule.IsGridVisible, MyTipo, 0)
+        If CtrlAppoggio.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue <> FormController.ActiveControl.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue Then
             If CtrlAppoggio.VarAddressAndSize.VarSource.Type <> ECTConst.AddressType.CONSTADD Then
-                Nbytecustom = CtrlAppoggio.VarAddressAndSize.VarSource.VariableDesignedSize(GlobalObj.IsGridVisible)
+                Nbytecustom = CtrlAppoggio.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible)
             End If 'variabile di tipo costante
         End If ' primo giro con indirizzo nuovo
         ' The byte count is kept between 1 and 8, so 0 becomes 1 and 12 becomes 8. This also keeps
@@ -237,10 +237,10 @@ Partial Public Class frmProperties
         ElseIf Nbytecustom > 8 Then
             Nbytecustom = 8
         End If
-        CtrlAppoggio.VarAddressAndSize.VarSource.CustomSize(GlobalObj.IsGridVisible) = Nbytecustom
+        CtrlAppoggio.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = Nbytecustom
         ' For a constant address, the designed size follows the custom size.
         If CtrlAppoggio.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.CONSTADD Then
-            CtrlAppoggio.VarAddressAndSize.VarSource.VariableDesignedSize(GlobalObj.IsGridVisible) = Nbytecustom
+            CtrlAppoggio.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible) = Nbytecustom
         End If
         ' This comparison must come before the clone's address is assigned back, otherwise the two
         ' would always match and no change would be flagged.
@@ -255,7 +255,7 @@ Partial Public Class frmProperties
         If Not AppContext.ComMng(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro).ElfOriented Or CtrlAppoggio.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.STATICADD Then
             ' The title shows the address in hex, so 4096 becomes "0x1000". A static address also
             ' gets its table index appended as "(*n)".
-            FormController.ActiveControl.CustomTitle = "0x" & Hex(CtrlAppoggio.VarAddressAndSize.VarSource.FullAddressProperty(GlobalObj.IsGridVisible).ReadOnlyAddressValue)
+            FormController.ActiveControl.CustomTitle = "0x" & Hex(CtrlAppoggio.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue)
             If CtrlAppoggio.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.STATICADD Then
                 FormController.ActiveControl.CustomTitle = FormController.ActiveControl.CustomTitle & "(*" & Trim(Str(CtrlAppoggio.VarAddressAndSize.VarSource.StaticTableIndex)) & ")"
             End If

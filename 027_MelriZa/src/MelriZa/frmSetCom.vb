@@ -153,8 +153,8 @@ Public Class frmSetCom
         RuntimeOptions.ASYNC_ENA = AsyncCheck.Checked
         If RuntimeOptions.ASYNC_ENA Then formUI.RemoteDeviceManager.SetGeneralSetting("Async", New JalroTec(Boolean.TrueString)) Else formUI.RemoteDeviceManager.SetGeneralSetting("Async", New JalroTec(Boolean.FalseString))
 
-        DisplaySettings.DisplayPreviewEnable = BoolToInt01(DisplayPreviewEnable.Checked)
-        formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DisplayPreviewImage", "Enabled", DisplaySettings.DisplayPreviewEnable, False, False)
+        MelriZaCommonModule.DisplayPreviewEnable = BoolToInt01(DisplayPreviewEnable.Checked)
+        formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DisplayPreviewImage", "Enabled", MelriZaCommonModule.DisplayPreviewEnable, False, False)
         AppData.DockedTabsEnabled = BoolToInt01(ActivateDockedTabs.Checked)
         formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DockedTabs", "Enabled", AppData.DockedTabsEnabled, False, False)
         DockManager.RefreshDockedTabs()
@@ -207,13 +207,13 @@ Public Class frmSetCom
         prevval = Val(DisplayPreviewImageMaxSize.Text)
         If prevval <= 0 Or prevval > 500 Then
             prevval = 150
-            DisplaySettings.DisplayPreviewImageMaxSize = CInt(prevval)
+            MelriZaCommonModule.DisplayPreviewImageMaxSize = CInt(prevval)
         Else
-            DisplaySettings.DisplayPreviewImageMaxSize = CInt(prevval)
+            MelriZaCommonModule.DisplayPreviewImageMaxSize = CInt(prevval)
         End If
 
         ' Str(150) is " 150", and Trim stores "150".
-        formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DisplayPreviewImage", "MaxSize", Trim(Str(DisplaySettings.DisplayPreviewImageMaxSize)), False, False)
+        formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DisplayPreviewImage", "MaxSize", Trim(Str(MelriZaCommonModule.DisplayPreviewImageMaxSize)), False, False)
         AppData.DisablePotAfterStore = BoolToInt01(PotOffAfterStore.Checked)
         formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DisablePotAfterStore", "Enabled", AppData.DisablePotAfterStore, False, False)
 
@@ -315,7 +315,7 @@ Public Class frmSetCom
         ' are not reset here, and anything but 1 shows unchecked.
         If AppData.LearnEnabled <> 0 And AppData.LearnEnabled <> 1 Then AppData.LearnEnabled = 0
         If AppData.AuxiliaryFlag <> 0 And AppData.AuxiliaryFlag <> 1 Then AppData.AuxiliaryFlag = 0
-        If DisplaySettings.DisplayPreviewEnable <> 0 And DisplaySettings.DisplayPreviewEnable <> 1 Then DisplaySettings.DisplayPreviewEnable = 0
+        If MelriZaCommonModule.DisplayPreviewEnable <> 0 And MelriZaCommonModule.DisplayPreviewEnable <> 1 Then MelriZaCommonModule.DisplayPreviewEnable = 0
         If AppData.DockedTabsEnabled <> 0 And AppData.DockedTabsEnabled <> 1 Then AppData.DockedTabsEnabled = 0
         If AppData.DisablePotAfterStore <> 0 And AppData.DisablePotAfterStore <> 1 Then AppData.DisablePotAfterStore = 0
         If AppConfig.ExternalKnobsType <> 0 And AppConfig.ExternalKnobsType <> 1 Then AppConfig.ExternalKnobsType = 0
@@ -325,10 +325,10 @@ Public Class frmSetCom
         learnEnable.Checked = (AppData.LearnEnabled <> 0)
         ActivateDockedTabs.Checked = (AppData.DockedTabsEnabled <> 0)
         ' The docked-tabs option can be changed only when EnableTab1000 returns 0.
-        ActivateDockedTabs.Enabled = (DisplaySettings.EnableTab1000() = 0)
+        ActivateDockedTabs.Enabled = (MelriZaCommonModule.EnableTab1000() = 0)
         ActivateDockedTabs.Visible = True
-        DisplayPreviewEnable.Checked = (DisplaySettings.DisplayPreviewEnable <> 0)
-        DisplayPreviewImageMaxSize.Text = Trim(Str(DisplaySettings.DisplayPreviewImageMaxSize))
+        DisplayPreviewEnable.Checked = (MelriZaCommonModule.DisplayPreviewEnable <> 0)
+        DisplayPreviewImageMaxSize.Text = Trim(Str(MelriZaCommonModule.DisplayPreviewImageMaxSize))
         PotOffAfterStore.Checked = (AppData.DisablePotAfterStore <> 0)
         EnableSerialPorts.Checked = AppData.SerialPortsEnable
         serialcomtype.Checked = (AppConfig.ExternalKnobsType = 0)

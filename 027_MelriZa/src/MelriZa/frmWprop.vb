@@ -7,14 +7,14 @@ Public Class frmWprop
     Public windowindex As Integer
     Private Sub frmWprop_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
 
-        Call CalneZa.EvneZa.Carico_lingua_form(AppContext.AppContext.LanguageIndex, W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName, Me, MyBase.Name, False)
+        Call CalneZa.EvneZa.Carico_lingua_form(AppContext.AppContext.LanguageIndex, MelriZaCommonModule.OperatorName, Me, MyBase.Name, False)
         Dim openFlag As Boolean
         Dim Filename As String
         Select Case windowindex
             Case Is > -1
                 ' Folder, backslash, name and extension, each trimmed; the extension must carry
                 ' its own dot, e.g. "C:\Maps", "Engine", ".dat" gives "C:\Maps\Engine.dat".
-                Filename = Trim(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowindex).Databasepath) & "\" & Trim(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowindex).DatabaseName) & Trim(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowindex).DatabaseExtension)
+                Filename = Trim(MelriZaCommonModule.FormStates(windowindex).Databasepath) & "\" & Trim(MelriZaCommonModule.FormStates(windowindex).DatabaseName) & Trim(MelriZaCommonModule.FormStates(windowindex).DatabaseExtension)
                 ' A missing file leaves the labels empty and shows no error.
                 If System.IO.File.Exists(Filename) = True Then
                     Dim objdb As DorroLio.EFITBaseNET
@@ -22,7 +22,7 @@ Public Class frmWprop
 
                     DorroLio.EFIDbModule.EFIDbOpen(objdb, Filename, openFlag, "", False, False)
                     objdb.EFIDtbSetActiveTable("WinCfgInfo", 0, False)
-                    val0.Text = Trim(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowindex).DatabaseName)
+                    val0.Text = Trim(MelriZaCommonModule.FormStates(windowindex).DatabaseName)
                     val1.Text = objdb.EFIDtbTableRecordSet("Descrizione")
                     val2.Text = Filename
 
@@ -47,7 +47,7 @@ Public Class frmWprop
     Private Sub Timer1_Tick(sender As System.Object, e As System.EventArgs) Handles Timer1.Tick
         ' Polled every 500 ms so the window closes itself when the application exits or starts an
         ' import.
-        If W7kHE9rWcbWLx9JQ3mTM.AppState.IsClosing Or W7kHE9rWcbWLx9JQ3mTM.AppState.IsImporting Then Call Me.Close()
+        If MelriZaCommonModule.IsClosing Or MelriZaCommonModule.IsImporting Then Call Me.Close()
     End Sub
 End Class
 End Namespace

@@ -333,8 +333,8 @@ Module CalibrationTableTools
             Next
         Next
         'TITOLO GRIGLIA
-        grid.TopLeftHeaderCell.Style.ForeColor = W7kHE9rWcbWLx9JQ3mTM.AppState.BackgroundColor
-        grid.TopLeftHeaderCell.Style.BackColor = W7kHE9rWcbWLx9JQ3mTM.AppState.ForegroundColor
+        grid.TopLeftHeaderCell.Style.ForeColor = MelriZaCommonModule.BackgroundColor
+        grid.TopLeftHeaderCell.Style.BackColor = MelriZaCommonModule.ForegroundColor
 
         If pot.BreakPoint2_Count > 1 Then
             title = " "
@@ -351,10 +351,10 @@ Module CalibrationTableTools
             grid.TopLeftHeaderCell.Value = title
         End If
 
-        grid.ColumnHeadersDefaultCellStyle.BackColor = W7kHE9rWcbWLx9JQ3mTM.AppState.TextColor
-        grid.RowHeadersDefaultCellStyle.BackColor = W7kHE9rWcbWLx9JQ3mTM.AppState.TextColor
-        grid.DefaultCellStyle.ForeColor = W7kHE9rWcbWLx9JQ3mTM.AppState.BackgroundColor
-        grid.DefaultCellStyle.BackColor = W7kHE9rWcbWLx9JQ3mTM.AppState.ForegroundColor
+        grid.ColumnHeadersDefaultCellStyle.BackColor = MelriZaCommonModule.TextColor
+        grid.RowHeadersDefaultCellStyle.BackColor = MelriZaCommonModule.TextColor
+        grid.DefaultCellStyle.ForeColor = MelriZaCommonModule.BackgroundColor
+        grid.DefaultCellStyle.BackColor = MelriZaCommonModule.ForegroundColor
 
         ' After a full read the default vector becomes a copy of the displayed raw values.
         ' CommitEditedCell and UpdateCellFromRaw later refresh single entries of it after edits.
@@ -374,9 +374,9 @@ ReadDone:
         grid.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells)
         grid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells
 
-        ' The grid is shown again only when it was visible before and AppState.IsGridVisible is
+        ' The grid is shown again only when it was visible before and MelriZaCommonModule.IsGridVisible is
         ' set.
-        grid.Visible = wasVisible And W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible
+        grid.Visible = wasVisible And MelriZaCommonModule.IsGridVisible
 
         grid.Refresh()
 
@@ -386,8 +386,8 @@ SkipAll:
     End Function
     '### CARICA SFONDO E COLORE SCRITTE TABELLA POTENZIOMETRO
     Public Sub ApplyHeaderStyle(ByRef grid As CalneZa.DBDataGridView)
-        grid.RowHeadersDefaultCellStyle.BackColor = W7kHE9rWcbWLx9JQ3mTM.AppState.TextColor
-        grid.ColumnHeadersDefaultCellStyle.BackColor = W7kHE9rWcbWLx9JQ3mTM.AppState.TextColor
+        grid.RowHeadersDefaultCellStyle.BackColor = MelriZaCommonModule.TextColor
+        grid.ColumnHeadersDefaultCellStyle.BackColor = MelriZaCommonModule.TextColor
     End Sub
 
     ''' <summary>
@@ -457,17 +457,17 @@ SkipAll:
         wordFlagAddress = New CalneZa.AddressS
         wordAddress = New CalneZa.AddressS
 
-        If W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible = False Then Exit Sub
+        If MelriZaCommonModule.IsGridVisible = False Then Exit Sub
 
         tableLength = 0
-        If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, databaseName, AppContext.AppContext.DeviceCatalog) Then
+        If MelriZaCommonModule.FormStates(windowIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, databaseName, AppContext.AppContext.DeviceCatalog) Then
 
             deviceFound = False
-            TalvaLor.DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, deviceFound, True, True, W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, databaseName, deviceName)
-            passwordContent = AppContext.AppContext.CommChannels(0).ECTCommObj.ContenutoCampoGetPassSt(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
-            csiContent = AppContext.AppContext.CommChannels(0).ECTCommObj.ContenutoCampoCsiFromOpenedDatabase(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
+            TalvaLor.DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, deviceFound, True, True, MelriZaCommonModule.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, databaseName, deviceName)
+            passwordContent = AppContext.AppContext.CommChannels(0).ECTCommObj.ContenutoCampoGetPassSt(MelriZaCommonModule.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
+            csiContent = AppContext.AppContext.CommChannels(0).ECTCommObj.ContenutoCampoCsiFromOpenedDatabase(MelriZaCommonModule.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
 
-            memoryMapRows = W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("MemoryMap").[Select]("CalibrationType=" & Str(CByte(1)), "Counter ASC")
+            memoryMapRows = MelriZaCommonModule.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("MemoryMap").[Select]("CalibrationType=" & Str(CByte(1)), "Counter ASC")
 
             downloadRows = New System.Data.DataRow() {}
             uploadRows = New System.Data.DataRow() {}
@@ -477,7 +477,7 @@ SkipAll:
             AppContext.AppContext.DeviceCatalog.RicavaInsiemi_download_upload_editable_exportable(memoryMapRows, 1, downloadRows, uploadRows, editableRows, exportableRows)
             ' The start of the first calibration-type-1 memory map row is the reference for
             ' turning the flag address into a table-relative word address.
-            ammStart = AppContext.AppContext.CommChannels(0).ECTCommObj.Get_XA_AMMStartAddress(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, deviceName, memoryMapRows(0), "XA_AMMStartAddress")
+            ammStart = AppContext.AppContext.CommChannels(0).ECTCommObj.Get_XA_AMMStartAddress(MelriZaCommonModule.IsGridVisible, deviceName, memoryMapRows(0), "XA_AMMStartAddress")
 
             If ammStart.IsOK = False Then Exit Sub
 
@@ -487,20 +487,20 @@ SkipAll:
             'VERIFICA ADDRESS INIZIO ED END AMM X PROCEDERE CON VERIFICA PAROLA
             If editableRows.Length < mapIndex Then
                 messageArgs = New String() {Str(mapIndex)}
-                messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageCode, W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName, MsgBoxStyle.OkOnly, 31, messageArgs)
+                messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 31, messageArgs)
                 Exit Sub
             End If
 
-            tableStart = AppContext.AppContext.CommChannels(0).ECTCommObj.Get_XA_AMMStartAddress(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, deviceName, editableRows(mapIndex - 1), "XA_AMMStartAddress")
+            tableStart = AppContext.AppContext.CommChannels(0).ECTCommObj.Get_XA_AMMStartAddress(MelriZaCommonModule.IsGridVisible, deviceName, editableRows(mapIndex - 1), "XA_AMMStartAddress")
 
             If tableStart.IsOK = False Then Exit Sub
 
-            If AppContext.AppContext.CommChannels(0).ECTCommObj.GetLunghezzaTabella(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, editableRows(mapIndex - 1), deviceName, "XA_AMMStartAddress", "XA_AMMStopAddress", "XAV_SizeValue", tableLength) = False Then Exit Sub
+            If AppContext.AppContext.CommChannels(0).ECTCommObj.GetLunghezzaTabella(MelriZaCommonModule.IsGridVisible, editableRows(mapIndex - 1), deviceName, "XA_AMMStartAddress", "XA_AMMStopAddress", "XAV_SizeValue", tableLength) = False Then Exit Sub
             pot.Parola_richiesta = AppContext.AppContext.CommChannels(0).ECTCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(editableRows(mapIndex - 1), deviceName, CalneZa.EvneZa.ContenutoCampoStpp(csiContent), passwordContent <> "", wordFlagAddress)
             If pot.Parola_richiesta = True Then
                 If wordFlagAddress.IsOK = False Then
                     messageArgs = New String(-1) {}
-                    messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageCode, W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName, MsgBoxStyle.OkOnly, 32, messageArgs)
+                    messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 32, messageArgs)
                     Exit Sub
                 End If
                 ' The word sits at the same distance before the table as the flag does before the
@@ -526,10 +526,10 @@ SkipAll:
             If pot.Parola_richiesta = True Then
                 checkSkipped = False
                 passwordChanged = False
-                If AppContext.AppContext.GridFilterService.Check_Parola_Tabelle(CType(AppContext.AppContext.MainMenuForm, Form).Text, W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, AppContext.AppContext.CommChannels(0).ECTCommObj, deviceName, wordAddress.ReadOnlyAddressValue(), mapIndex, AppContext.AppContext.LanguageCode, W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName, False, checkSkipped, passwordChanged) = True Then
+                If AppContext.AppContext.GridFilterService.Check_Parola_Tabelle(CType(AppContext.AppContext.MainMenuForm, Form).Text, MelriZaCommonModule.IsGridVisible, AppContext.AppContext.CommChannels(0).ECTCommObj, deviceName, wordAddress.ReadOnlyAddressValue(), mapIndex, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName, False, checkSkipped, passwordChanged) = True Then
                     passwordOk = True
 
-                    AppContext.AppContext.CommChannels(0).ECTCommObj.ApriMappa(deviceName, passwordContent, mapIndex, W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible)
+                    AppContext.AppContext.CommChannels(0).ECTCommObj.ApriMappa(deviceName, passwordContent, mapIndex, MelriZaCommonModule.IsGridVisible)
                     ApplicationRuntime.PollingModule.CheckDescriptorCompatibility(windowIndex, deviceName, 1, mapIndex, wordAddress, control.StoreDescriptorName)
 
                     If passwordChanged = True Then
@@ -569,7 +569,7 @@ SkipAll:
     ''' </summary>
     Public Function LoadTableForBreakPoint(ByVal windowIndex As Integer, ByVal control As TalvaLor.CtrlWinClass, ByVal pot As MelriZa.Controllo_tipo_potenziometro, ByVal grid As CalneZa.DBDataGridView) As Boolean
 
-        If W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible And pot.ContenutoCampoPerAperturaMappa <> "" Then
+        If MelriZaCommonModule.IsGridVisible And pot.ContenutoCampoPerAperturaMappa <> "" Then
 
             Dim windowTitle As String
             windowTitle = App.DeviceStatus.CalibrationTools.GetWindowTitle(control)
@@ -598,22 +598,22 @@ SkipAll:
         Dim windowIndex As Short
         windowIndex = control.windowindex
         Dim found As Boolean
-        Dim pot As MelriZa.Controllo_tipo_potenziometro = W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, found)
+        Dim pot As MelriZa.Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, found)
 
         If pot.PotArrayType = 0 And App.KnobControl.KnobController.HasCalibrationPassword(control) Or pot.iniziotabella = 0 Or Not pot.tabellaCollegatacaricataCorrettamente Then
 
             ' An unset table start always needs the database read, whatever the caller asked.
             If pot.iniziotabella = 0 Then skipTableLoad = False
-            If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, control.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
+            If MelriZaCommonModule.FormStates(windowIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, control.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
 
-                ResolveStoreDescriptor(windowIndex, W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, control)
+                ResolveStoreDescriptor(windowIndex, MelriZaCommonModule.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, control)
 
-                If HasValidCalibrationType(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, control) Then
+                If HasValidCalibrationType(MelriZaCommonModule.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, control) Then
 
                     If skipTableLoad = False Then
 
                         Dim staticTableStart As New CalneZa.AddressS
-                        staticTableStart = AppContext.AppContext.CommChannels(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, control.DbMisBasePuro_get(), False, True)
+                        staticTableStart = AppContext.AppContext.CommChannels(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(MelriZaCommonModule.IsGridVisible, control.DbMisBasePuro_get(), False, True)
 
                         If staticTableStart.IsOK And App.KnobControl.KnobController.HasCalibrationPassword(control) Then
                             LoadCalibrationFromDatabase(control.windowindex, control.DbMisCompleto_get(), control, pot)
@@ -634,7 +634,7 @@ SkipAll:
                             variableKey = Trim(CStr(control.VarAddressAndSize.VarSource.StaticTableIndex))
                         End If
 
-                        reloaded = ReloadCalibrationControl(forceReload, windowIndex, W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso, Trim(control.StoreDescriptorName), variableKey, reportCode, pot, control)
+                        reloaded = ReloadCalibrationControl(forceReload, windowIndex, MelriZaCommonModule.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso, Trim(control.StoreDescriptorName), variableKey, reportCode, pot, control)
 
                         If reloaded = True Then
 
@@ -654,12 +654,12 @@ SkipAll:
                             ' With skipTableLoad the display is not rebuilt, and PotArrayType 0
                             ' makes the next call to this method reload.
                             If skipTableLoad = False Then
-                                W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(control.windowindex).UpdatePotentiometerDisplay(True, control, -1, False, True, True)
+                                MelriZaCommonModule.ItemControllers(control.windowindex).UpdatePotentiometerDisplay(True, control, -1, False, True, True)
                                 displayUpdated = True
                             Else
                                 pot.PotArrayType = 0
                             End If
-                            W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(control.windowindex).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
+                            MelriZaCommonModule.FormStates(control.windowindex).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
 
                         End If
                     Else
@@ -693,25 +693,25 @@ SkipAll:
         Dim correctedRaw As UInt64
         Dim decimals As String
 
-        If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(control.windowindex).Loaded = False Then Exit Sub
+        If MelriZaCommonModule.FormStates(control.windowindex).Loaded = False Then Exit Sub
 
         If control.StoreMapVisibility = False Then Exit Sub
 
-        Dim markerColor As System.Drawing.Color = W7kHE9rWcbWLx9JQ3mTM.AppState.MarkerColor
+        Dim markerColor As System.Drawing.Color = MelriZaCommonModule.MarkerColor
         Dim backColor As System.Drawing.Color
 
         ' HighlightColor is used when not communicating, writes are disabled or the calibration is
         ' read-only. AlarmColor means a correction type outside 1 to 3. SelectionColor means a
         ' correction would change the cell, and GridColor that it would not.
         If App.KnobControl.KnobController.IsCommunicating = False Or control.StoreToCalibration1Enable = False Or pot.ReadOnlyCalibration = True Then
-            backColor = W7kHE9rWcbWLx9JQ3mTM.AppState.HighlightColor
+            backColor = MelriZaCommonModule.HighlightColor
         Else
             If control.CorrectionTypeDaDDBReadOnly < 1 Or control.CorrectionTypeDaDDBReadOnly > 3 Then
-                backColor = W7kHE9rWcbWLx9JQ3mTM.AppState.AlarmColor
+                backColor = MelriZaCommonModule.AlarmColor
             ElseIf ComputeCorrectedValue(control, currentValue, currentRaw, correctedValue, correctedRaw) = True Then
-                backColor = W7kHE9rWcbWLx9JQ3mTM.AppState.SelectionColor
+                backColor = MelriZaCommonModule.SelectionColor
             Else
-                backColor = W7kHE9rWcbWLx9JQ3mTM.AppState.GridColor
+                backColor = MelriZaCommonModule.GridColor
             End If
         End If
 
@@ -773,7 +773,7 @@ SkipAll:
                 Catch ex As Exception
                     CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                 End Try
-                visibleColumns = W7kHE9rWcbWLx9JQ3mTM.AppState.DisplayMode
+                visibleColumns = MelriZaCommonModule.DisplayMode
                 ' The first displayed cell is placed about half a page before the found cell.
                 ' Example: 11 visible rows give a margin of 5, so found row 8 scrolls to row 3.
                 ' The margin is cut to the found index near the top or left.
@@ -908,7 +908,7 @@ SkipAll:
         Dim value, minValue, maxValue, limitA, limitB As Double
         Dim byteCount As Integer
         Dim found As Boolean
-        Dim pot As MelriZa.Controllo_tipo_potenziometro = W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, found)
+        Dim pot As MelriZa.Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, found)
 
         If control.CorrectionTypeDaDDBReadOnly < 1 Then Exit Sub
         If column > 0 Or row > 0 Then
@@ -953,14 +953,14 @@ SkipAll:
     ''' </summary>
     Public Sub ResetLastCellColor(ByRef control As TalvaLor.CtrlWinClass, ByRef pot As MelriZa.Controllo_tipo_potenziometro, ByRef grid As CalneZa.DBDataGridView, ByVal windowIndex As Short, ByVal controlId As Integer)
         '#### CORRENTE SFONDO GRIGLIA POTENZIOMETRO
-        If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).Loaded = False Then Exit Sub
+        If MelriZaCommonModule.FormStates(windowIndex).Loaded = False Then Exit Sub
 
         If control.StoreMapVisibility = False Then Exit Sub
 
         If pot.ultimaRigaModificata >= 0 And pot.ultimaRigaModificata < grid.Rows.Count Then
             If pot.ultimaColonnaModificata >= 0 And pot.ultimaColonnaModificata < grid.Columns.Count Then
-                grid.Rows(pot.ultimaRigaModificata).Cells(pot.ultimaColonnaModificata).Style.ForeColor = W7kHE9rWcbWLx9JQ3mTM.AppState.BackgroundColor
-                grid.Rows(pot.ultimaRigaModificata).Cells(pot.ultimaColonnaModificata).Style.BackColor = W7kHE9rWcbWLx9JQ3mTM.AppState.ForegroundColor
+                grid.Rows(pot.ultimaRigaModificata).Cells(pot.ultimaColonnaModificata).Style.ForeColor = MelriZaCommonModule.BackgroundColor
+                grid.Rows(pot.ultimaRigaModificata).Cells(pot.ultimaColonnaModificata).Style.BackColor = MelriZaCommonModule.ForegroundColor
             End If
         End If
     End Sub
@@ -1103,7 +1103,7 @@ SkipAll:
             readBytes = New Byte() {}
             ' The read counts only when exactly byteCount bytes come back. A short read counts as
             ' a mismatch. readBytes is 1-based.
-            If AppContext.AppContext.CommChannels(0).ECTCommObj.SCO_ReadCAN_versioni(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, pot.DeviceName, address, byteCount, readBytes, readOk) = byteCount Then
+            If AppContext.AppContext.CommChannels(0).ECTCommObj.SCO_ReadCAN_versioni(MelriZaCommonModule.IsGridVisible, pot.DeviceName, address, byteCount, readBytes, readOk) = byteCount Then
                 Select Case byteCount
                     Case 1
                         If readBytes(1) <> bytesAfter(1) Then verified = False
@@ -1175,7 +1175,7 @@ SkipAll:
             If hasEditable = False Then
                 Dim emptyArgs As String()
                 emptyArgs = {}
-                messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageCode, W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName, MsgBoxStyle.OkOnly, 145, emptyArgs)
+                messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 145, emptyArgs)
                 GoTo StoreDone
             End If
         Else
@@ -1188,16 +1188,16 @@ SkipAll:
 
         Dim windowIndex As Short
 
-        For windowIndex = 0 To UBound(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates)
-            If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).Loaded = True Then
-                For Each currentControl As TalvaLor.CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.AppState.ControlCache(windowIndex).Values
+        For windowIndex = 0 To UBound(MelriZaCommonModule.FormStates)
+            If MelriZaCommonModule.FormStates(windowIndex).Loaded = True Then
+                For Each currentControl As TalvaLor.CtrlWinClass In MelriZaCommonModule.ControlCache(windowIndex).Values
                     Select Case currentControl.tipo
                         Case 6
                             ' Only controls with a descriptor, a calibration password, the
                             ' updatable flag, calibration writes allowed and a visible store map
                             ' are committed. This matches the filter in CheckPendingCalibration.
                             If Trim(currentControl.StoreDescriptorName) <> "" And App.KnobControl.KnobController.HasCalibrationPassword(currentControl) And currentControl.CtrlAggiornabile And currentControl.StoreToCalibration1Enable And currentControl.StoreMapVisibility Then
-                                Dim pot As MelriZa.Controllo_tipo_potenziometro = W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(currentControl.windowindex).FindPotentiometer(currentControl.MyKeyInCollection, found)
+                                Dim pot As MelriZa.Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(currentControl.windowindex).FindPotentiometer(currentControl.MyKeyInCollection, found)
 
                                 If pot.ReadOnlyCalibration = False Then CommitEditedCell(currentControl, pot)
                             End If
@@ -1210,10 +1210,10 @@ SkipAll:
 
         ' With RetryLimit 0 the knob refresh and the rescan are skipped, but the queued writes are
         ' still reported.
-        If W7kHE9rWcbWLx9JQ3mTM.AppState.RetryLimit > 0 Then
-            For windowIndex = 0 To UBound(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates)
-                If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).Loaded = True Then
-                    For Each currentControl As TalvaLor.CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.AppState.ControlCache(windowIndex).Values
+        If MelriZaCommonModule.RetryLimit > 0 Then
+            For windowIndex = 0 To UBound(MelriZaCommonModule.FormStates)
+                If MelriZaCommonModule.FormStates(windowIndex).Loaded = True Then
+                    For Each currentControl As TalvaLor.CtrlWinClass In MelriZaCommonModule.ControlCache(windowIndex).Values
                         Select Case currentControl.tipo
                             Case 6
                                 currentControl.LastF4ValorePotComeStringa_ING = Trim(Str(currentControl.CustomDatoDefaultInBinario_positivo))
@@ -1221,10 +1221,10 @@ SkipAll:
                         End Select
                     Next
                 End If
-                If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).Loaded = True Then W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(windowIndex).RefreshControls()
+                If MelriZaCommonModule.FormStates(windowIndex).Loaded = True Then MelriZaCommonModule.ItemControllers(windowIndex).RefreshControls()
             Next
 
-            If W7kHE9rWcbWLx9JQ3mTM.AppState.RetryLimit = 1 Then
+            If MelriZaCommonModule.RetryLimit = 1 Then
                 If App.KnobControl.KnobController.IsCommunicating Then ApplicationRuntime.PollingModule.RunPeriodicScan()
             End If
         End If
@@ -1250,7 +1250,7 @@ StoreDone:
         Dim value As Double
         Dim index As Integer
         Dim found As Boolean
-        Dim pot As MelriZa.Controllo_tipo_potenziometro = W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, found)
+        Dim pot As MelriZa.Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, found)
 
         If pot.BreakPoint3_Exists = False Then Exit Sub
         With pot
@@ -1287,7 +1287,7 @@ StoreDone:
         Dim bestDistance As Double
         Dim bestIndex As Integer
         Dim found As Boolean
-        Dim pot As MelriZa.Controllo_tipo_potenziometro = W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, found)
+        Dim pot As MelriZa.Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, found)
         ' Returns -1 when there is no BP3. Otherwise it gives the 1-based plane whose BP3 value is
         ' nearest the live channel, and 1 when there are no planes.
         result = -1
@@ -1315,11 +1315,11 @@ StoreDone:
     ''' For non-equispaced tables of types 2 and 4 (columns) or 3 and 5 (rows, then columns), a
     ''' breakpoint equal to the first one starts a repeated section. The element just before it is
     ''' hidden, and every earlier row or column gets a copy of the current one's data. Nothing is
-    ''' done when AppState.NextIndex is 1.
+    ''' done when MelriZaCommonModule.NextIndex is 1.
     ''' </summary>
     Public Sub MirrorSymmetricArray(ByVal windowIndex As Integer, ByVal control As TalvaLor.CtrlWinClass, ByVal pot As MelriZa.Controllo_tipo_potenziometro, ByVal grid As CalneZa.DBDataGridView)
 
-        If W7kHE9rWcbWLx9JQ3mTM.AppState.NextIndex = 1 Then Exit Sub
+        If MelriZaCommonModule.NextIndex = 1 Then Exit Sub
 
         Select Case pot.PotArrayType
             Case 2, 4
@@ -1458,7 +1458,7 @@ StoreDone:
         Dim limitA, limitB As Double
         Dim found As Boolean
 
-        Dim pot As MelriZa.Controllo_tipo_potenziometro = W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, found)
+        Dim pot As MelriZa.Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, found)
 
         changed = False
         If control.CorrectionTypeDaDDBReadOnly >= 1 Then
@@ -1884,7 +1884,7 @@ DownloadDone:
         pot.BreakPoint1_Label = sourceRows(0).Item("BreakPoint1_Label")
         pot.BreakPoint1_Format = sourceRows(0).Item("BreakPoint1_Format")
         pot.BreakPoint1_Signed = sourceRows(0).Item("Signed")
-        pot.BreakPoint1_ReferenceChannel.InitAsChannel(sourceRows(0).Item("BreakPoint1_ReferenceChannel"), dataset, deviceKey, elfOriented, W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible)
+        pot.BreakPoint1_ReferenceChannel.InitAsChannel(sourceRows(0).Item("BreakPoint1_ReferenceChannel"), dataset, deviceKey, elfOriented, MelriZaCommonModule.IsGridVisible)
 
         Dim formulaId As String = ""
         Dim formula As String = ""
@@ -1982,7 +1982,7 @@ DownloadDone:
             pot.BreakPoint2_Label = sourceRows(0).Item(prefix & "Label")
             pot.BreakPoint2_Format = sourceRows(0).Item(prefix & "Format")
             pot.BreakPoint2_Signed = sourceRows(0).Item("Signed")
-            pot.BreakPoint2_ReferenceChannel.InitAsChannel(sourceRows(0).Item(prefix & "ReferenceChannel"), dataset, deviceKey, elfOriented, W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible)
+            pot.BreakPoint2_ReferenceChannel.InitAsChannel(sourceRows(0).Item(prefix & "ReferenceChannel"), dataset, deviceKey, elfOriented, MelriZaCommonModule.IsGridVisible)
 
             Dim formulaId As String = ""
             Dim formula As String = ""
@@ -2075,7 +2075,7 @@ DownloadDone:
             pot.BreakPoint3_Label = row.Item("BreakPoint3_Label")
             pot.BreakPoint3_Format = row.Item("BreakPoint3_Format")
             pot.BreakPoint3_Signed = row.Item("Signed")
-            pot.BreakPoint3_ReferenceChannel.InitAsChannel(row.Item("BreakPoint3_ReferenceChannel"), dataset, deviceKey, elfOriented, W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible)
+            pot.BreakPoint3_ReferenceChannel.InitAsChannel(row.Item("BreakPoint3_ReferenceChannel"), dataset, deviceKey, elfOriented, MelriZaCommonModule.IsGridVisible)
 
             Dim formulaId As String = ""
             Dim formula As String = ""
@@ -2195,7 +2195,7 @@ DownloadDone:
             lineIndex = lineIndex + 1
             If lineIndex > lastLine Then
                 Dim messageArgs As String() = {Str(lineIndex)}
-                messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageCode, W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName, MsgBoxStyle.OkOnly, 36, messageArgs)
+                messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 36, messageArgs)
             Else
                 text = lines(lineIndex).Text
                 ' A type-3 line continues the record and is parsed into the next lineNumber. Any
@@ -2237,7 +2237,7 @@ DownloadDone:
             If pot.lastdato1 = "no" Then pot.lastdato1 = ""
             If pot.lastdato2 = "no" Then pot.lastdato2 = ""
         Else
-            If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(control.windowindex).Loaded Then
+            If MelriZaCommonModule.FormStates(control.windowindex).Loaded Then
                 AccessControl.EditPermissions.SetEditEnabled(False)
 
                 AppContext.AppContext.NotifyReadFailure()
@@ -2278,7 +2278,7 @@ DownloadDone:
     Public Sub ResetCalibrationPassword(ByVal windowIndex As Integer, ByVal control As TalvaLor.CtrlWinClass)
         CalneZa.CommonModuleAC.SuperDebugPrint("reset password pot")
         Dim found As Boolean
-        Dim pot As MelriZa.Controllo_tipo_potenziometro = W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, found)
+        Dim pot As MelriZa.Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, found)
         If found Then
             pot.iniziotabella = 0
             pot.tabellaCollegatacaricataCorrettamente = False
@@ -2290,7 +2290,7 @@ DownloadDone:
 
             Call App.KnobControl.KnobController.RecalculateKnobRange(control.windowindex, control)
             If App.KnobControl.KnobController.IsCommunicating Then
-                If control.PotSliderID = 7 Then W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(control.windowindex).SetPointerValue(control, W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(control.windowindex).GetClampedPointerValue(control))
+                If control.PotSliderID = 7 Then MelriZaCommonModule.ItemControllers(control.windowindex).SetPointerValue(control, MelriZaCommonModule.ItemControllers(control.windowindex).GetClampedPointerValue(control))
             End If
 
         End If
@@ -2298,7 +2298,7 @@ DownloadDone:
     Public Sub ShowCalibrationError(ByVal deviceName As String)
         Dim messageResult As MsgBoxResult
         Dim messageArgs As String() = {deviceName}
-        messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageCode, W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName, MsgBoxStyle.OkOnly, 33, messageArgs)
+        messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 33, messageArgs)
     End Sub
 
     ''' <summary>
@@ -2336,16 +2336,16 @@ DownloadDone:
         End If
     End Sub
     ''' <summary>
-    ''' Reads a single byte only while AppState.IsGridVisible is set. Otherwise it returns False
+    ''' Reads a single byte only while MelriZaCommonModule.IsGridVisible is set. Otherwise it returns False
     ''' with value 0. The device call must return exactly 1 to count as a read.
     ''' </summary>
     Public Function ReadCanByte(ByVal deviceName As String, ByVal address As UInt64, ByRef value As Byte) As Boolean
         Dim readBytes() As Byte
         Dim readOk As Boolean
 
-        If W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible Then
+        If MelriZaCommonModule.IsGridVisible Then
             readBytes = {}
-            If AppContext.AppContext.CommChannels(0).ECTCommObj.SCO_ReadCAN_versioni(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, deviceName, address, 1, readBytes, readOk) = 1 Then
+            If AppContext.AppContext.CommChannels(0).ECTCommObj.SCO_ReadCAN_versioni(MelriZaCommonModule.IsGridVisible, deviceName, address, 1, readBytes, readOk) = 1 Then
                 value = readBytes(1)
                 Return True
             Else
@@ -2381,9 +2381,9 @@ DownloadDone:
 
     Public Sub RefreshAllPanels()
         Dim windowIndex As Short
-        For windowIndex = 0 To UBound(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates)
-            If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).Loaded Then
-                W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(windowIndex).MarkSwitchedDevices()
+        For windowIndex = 0 To UBound(MelriZaCommonModule.FormStates)
+            If MelriZaCommonModule.FormStates(windowIndex).Loaded Then
+                MelriZaCommonModule.ItemControllers(windowIndex).MarkSwitchedDevices()
             End If
         Next
     End Sub
@@ -2394,15 +2394,15 @@ DownloadDone:
     Public Sub ClearAllHighlights()
         Dim windowIndex As Short
         Dim found As Boolean
-        For windowIndex = 0 To UBound(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates)
-            If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).Loaded Then
-                For Each currentControl As TalvaLor.CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.AppState.ControlCache(windowIndex).Values
+        For windowIndex = 0 To UBound(MelriZaCommonModule.FormStates)
+            If MelriZaCommonModule.FormStates(windowIndex).Loaded Then
+                For Each currentControl As TalvaLor.CtrlWinClass In MelriZaCommonModule.ControlCache(windowIndex).Values
                     If currentControl.CtrlAggiornabile Then
                         Select Case currentControl.tipo
                             Case 6
                                 If App.KnobControl.KnobController.HasCalibrationPassword(currentControl) Then
 
-                                    Dim pot As MelriZa.Controllo_tipo_potenziometro = W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(currentControl.windowindex).FindPotentiometer(currentControl.MyKeyInCollection, found)
+                                    Dim pot As MelriZa.Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(currentControl.windowindex).FindPotentiometer(currentControl.MyKeyInCollection, found)
                                     If pot.MySideGrid.Visible Then
                                         ResetLastCellColor(currentControl, pot, pot.MySideGrid, windowIndex, currentControl.ID)
                                         pot.lastdato1 = "no"
@@ -2432,29 +2432,29 @@ DownloadDone:
         Dim found As Boolean
         Dim newBp3Index As Integer
 
-        For windowIndex = 0 To UBound(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates)
-            If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).Loaded Then
-                For Each currentControl As TalvaLor.CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.AppState.ControlCache(windowIndex).Values
+        For windowIndex = 0 To UBound(MelriZaCommonModule.FormStates)
+            If MelriZaCommonModule.FormStates(windowIndex).Loaded Then
+                For Each currentControl As TalvaLor.CtrlWinClass In MelriZaCommonModule.ControlCache(windowIndex).Values
                     If currentControl.CtrlAggiornabile Then
 
                         Select Case currentControl.tipo
 
                             Case 104
-                                Dim curveArray As MelriZa.Controllo_tipo_CalibrationArray = W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(currentControl.windowindex).FindCalibrationArray(currentControl.MyKeyInCollection, found)
+                                Dim curveArray As MelriZa.Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(currentControl.windowindex).FindCalibrationArray(currentControl.MyKeyInCollection, found)
 
-                                If W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible And curveArray.animation_referenceOK And curveArray.animation_activeVar And curveArray.animation_requested Then
-                                    If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).ReferenceChannel_BP1.EsitoUltimaLettura Then
-                                        curveArray.AnalizzaCanaleAnimazione(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, 1, W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).ReferenceChannel_BP1, channelValue)
+                                If MelriZaCommonModule.IsGridVisible And curveArray.animation_referenceOK And curveArray.animation_activeVar And curveArray.animation_requested Then
+                                    If MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP1.EsitoUltimaLettura Then
+                                        curveArray.AnalizzaCanaleAnimazione(MelriZaCommonModule.IsGridVisible, 1, MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP1, channelValue)
                                         bp1Value = channelValue
 
-                                        Select Case CInt(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).CalibrationArrayElementValuesDataRow("Type"))
+                                        Select Case CInt(MelriZaCommonModule.FormStates(windowIndex).CalibrationArrayElementValuesDataRow("Type"))
                                             Case 2, 4, 62, 64
-                                                If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).LastDato1_Grid <> "no" Then
+                                                If MelriZaCommonModule.FormStates(windowIndex).LastDato1_Grid <> "no" Then
                                                     curveArray.Aggiorna_breakpoint_attivo_in_Grid(bp1Value, bp2Value)
                                                 End If
 
                                             Case 7, 67
-                                                If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).LastDato1_Grid <> "no" Then
+                                                If MelriZaCommonModule.FormStates(windowIndex).LastDato1_Grid <> "no" Then
                                                     curveArray.Aggiorna_breakpoint_attivo_in_Grid_gradoni(bp1Value, bp2Value)
                                                 End If
                                         End Select
@@ -2462,22 +2462,22 @@ DownloadDone:
                                     Else
                                         curveArray.ripristina_colore_ex_breakpoint_attivo_in_Grid()
 
-                                        W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).LastDato1_Grid = "no"
-                                        W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).LastDato2_Grid = "no"
-                                        W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).Lastr_trovato = 0
-                                        W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).Lastc_trovato = 0
+                                        MelriZaCommonModule.FormStates(windowIndex).LastDato1_Grid = "no"
+                                        MelriZaCommonModule.FormStates(windowIndex).LastDato2_Grid = "no"
+                                        MelriZaCommonModule.FormStates(windowIndex).Lastr_trovato = 0
+                                        MelriZaCommonModule.FormStates(windowIndex).Lastc_trovato = 0
 
                                         If currentControl.TwoDChartType > 0 Then
-                                            If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).SymbolClearingStatus = False Then
-                                                W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).SymbolClearingStatus = True
-                                                W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).LastDato_Graph = "no"
+                                            If MelriZaCommonModule.FormStates(windowIndex).SymbolClearingStatus = False Then
+                                                MelriZaCommonModule.FormStates(windowIndex).SymbolClearingStatus = True
+                                                MelriZaCommonModule.FormStates(windowIndex).LastDato_Graph = "no"
                                                 CType(curveArray.StripGrafico.Labels(1), Nevron.Chart.NContentPanel).Visible = False
                                                 Try
                                                     If curveArray.StripGrafico.Charts(0).Axis(CType(2, Nevron.Chart.StandardAxis)).ConstLines.Count > 0 Then
                                                         ' The constant line is moved 1000 below the stored
                                                         ' axis minimum. SymbolClearingStatus makes this
                                                         ' happen once until something sets it back to False.
-                                                        CType(curveArray.StripGrafico.Charts(0).Axis(CType(2, Nevron.Chart.StandardAxis)).ConstLines(0), Nevron.Chart.NAxisConstLine).Value = W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).AssexGraficoMin - 1000.0
+                                                        CType(curveArray.StripGrafico.Charts(0).Axis(CType(2, Nevron.Chart.StandardAxis)).ConstLines(0), Nevron.Chart.NAxisConstLine).Value = MelriZaCommonModule.FormStates(windowIndex).AssexGraficoMin - 1000.0
                                                     End If
                                                 Catch ex As Exception
                                                     CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
@@ -2494,15 +2494,15 @@ DownloadDone:
                                         curveArray.ripristina_colore_ex_breakpoint_attivo_in_Grid()
                                     End If
 
-                                    W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).LastDato1_Grid = "no"
-                                    W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).LastDato2_Grid = "no"
-                                    W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).Lastr_trovato = 0
-                                    W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).Lastc_trovato = 0
+                                    MelriZaCommonModule.FormStates(windowIndex).LastDato1_Grid = "no"
+                                    MelriZaCommonModule.FormStates(windowIndex).LastDato2_Grid = "no"
+                                    MelriZaCommonModule.FormStates(windowIndex).Lastr_trovato = 0
+                                    MelriZaCommonModule.FormStates(windowIndex).Lastc_trovato = 0
 
                                     If currentControl.TwoDChartType > 0 Then
-                                        If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).SymbolClearingStatus = False Then
-                                            W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).SymbolClearingStatus = True
-                                            W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).LastDato_Graph = "no"
+                                        If MelriZaCommonModule.FormStates(windowIndex).SymbolClearingStatus = False Then
+                                            MelriZaCommonModule.FormStates(windowIndex).SymbolClearingStatus = True
+                                            MelriZaCommonModule.FormStates(windowIndex).LastDato_Graph = "no"
                                             If curveArray.StripGrafico.Labels.Count = 2 Then
                                                 If curveArray.StripGrafico.Labels(0).Text <> "" Then
                                                     curveArray.StripGrafico.Labels(1).Text = "" : CType(curveArray.StripGrafico.Labels(1), Nevron.Chart.NContentPanel).Visible = False
@@ -2512,7 +2512,7 @@ DownloadDone:
                                             With curveArray.StripGrafico.Charts(0)
                                                 If .Axes.Count > 2 Then
                                                     If .Axis(CType(2, Nevron.Chart.StandardAxis)).ConstLines.Count > 0 Then
-                                                        CType(.Axis(CType(2, Nevron.Chart.StandardAxis)).ConstLines(0), Nevron.Chart.NAxisConstLine).Value = W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).AssexGraficoMin - 1000.0
+                                                        CType(.Axis(CType(2, Nevron.Chart.StandardAxis)).ConstLines(0), Nevron.Chart.NAxisConstLine).Value = MelriZaCommonModule.FormStates(windowIndex).AssexGraficoMin - 1000.0
                                                     End If
                                                 End If
                                             End With
@@ -2524,21 +2524,21 @@ DownloadDone:
                                 End If
 
                             Case 105
-                                Dim cuboidArray As MelriZa.Controllo_tipo_CalibrationArray = W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(currentControl.windowindex).FindCalibrationArray(currentControl.MyKeyInCollection, found)
+                                Dim cuboidArray As MelriZa.Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(currentControl.windowindex).FindCalibrationArray(currentControl.MyKeyInCollection, found)
 
-                                If W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible And cuboidArray.animation_referenceOK And cuboidArray.animation_activeVar And cuboidArray.animation_requested Then
-                                    If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).ReferenceChannel_BP1.EsitoUltimaLettura And W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).ReferenceChannel_BP2.EsitoUltimaLettura Then
-                                        cuboidArray.AnalizzaCanaleAnimazione(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, 1, W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).ReferenceChannel_BP1, channelValue)
+                                If MelriZaCommonModule.IsGridVisible And cuboidArray.animation_referenceOK And cuboidArray.animation_activeVar And cuboidArray.animation_requested Then
+                                    If MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP1.EsitoUltimaLettura And MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP2.EsitoUltimaLettura Then
+                                        cuboidArray.AnalizzaCanaleAnimazione(MelriZaCommonModule.IsGridVisible, 1, MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP1, channelValue)
 
                                         bp1Value = channelValue
 
-                                        cuboidArray.AnalizzaCanaleAnimazione(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, 2, W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).ReferenceChannel_BP2, channelValue)
+                                        cuboidArray.AnalizzaCanaleAnimazione(MelriZaCommonModule.IsGridVisible, 2, MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP2, channelValue)
 
                                         bp2Value = channelValue
 
-                                        Select Case CInt(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).CalibrationArrayElementValuesDataRow("Type"))
+                                        Select Case CInt(MelriZaCommonModule.FormStates(windowIndex).CalibrationArrayElementValuesDataRow("Type"))
                                             Case 3, 5, 63, 65
-                                                If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).LastDato1_Grid <> "no" And W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).LastDato2_Grid <> "no" Then
+                                                If MelriZaCommonModule.FormStates(windowIndex).LastDato1_Grid <> "no" And MelriZaCommonModule.FormStates(windowIndex).LastDato2_Grid <> "no" Then
                                                     cuboidArray.Aggiorna_breakpoint_attivo_in_Grid(bp1Value, bp2Value)
                                                     If cuboidArray.GetVisualizzazione3d Then
                                                         cuboidArray.ChartVar_ValidAnimationPoint = True
@@ -2560,7 +2560,7 @@ DownloadDone:
                                                 End If
 
                                             Case 8, 68
-                                                If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).LastDato1_Grid <> "no" And W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).LastDato2_Grid <> "no" Then
+                                                If MelriZaCommonModule.FormStates(windowIndex).LastDato1_Grid <> "no" And MelriZaCommonModule.FormStates(windowIndex).LastDato2_Grid <> "no" Then
                                                     cuboidArray.Aggiorna_breakpoint_attivo_in_Grid_gradoni(bp1Value, bp2Value)
                                                 End If
 
@@ -2568,20 +2568,20 @@ DownloadDone:
                                     Else
                                         cuboidArray.ripristina_colore_ex_breakpoint_attivo_in_Grid()
 
-                                        W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).LastDato1_Grid = "no"
-                                        W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).LastDato2_Grid = "no"
-                                        W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).Lastr_trovato = 0
-                                        W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).Lastc_trovato = 0
+                                        MelriZaCommonModule.FormStates(windowIndex).LastDato1_Grid = "no"
+                                        MelriZaCommonModule.FormStates(windowIndex).LastDato2_Grid = "no"
+                                        MelriZaCommonModule.FormStates(windowIndex).Lastr_trovato = 0
+                                        MelriZaCommonModule.FormStates(windowIndex).Lastc_trovato = 0
 
                                         If currentControl.TwoDChartType > 0 Then
-                                            If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).SymbolClearingStatus = False Then
-                                                W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).SymbolClearingStatus = True
-                                                W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).LastDato_Graph = "no"
+                                            If MelriZaCommonModule.FormStates(windowIndex).SymbolClearingStatus = False Then
+                                                MelriZaCommonModule.FormStates(windowIndex).SymbolClearingStatus = True
+                                                MelriZaCommonModule.FormStates(windowIndex).LastDato_Graph = "no"
 
                                                 CType(cuboidArray.StripGrafico.Labels(1), Nevron.Chart.NContentPanel).Visible = False
                                                 Try
                                                     If cuboidArray.StripGrafico.Charts(0).Axis(CType(2, Nevron.Chart.StandardAxis)).ConstLines.Count > 0 Then
-                                                        CType(cuboidArray.StripGrafico.Charts(0).Axis(CType(2, Nevron.Chart.StandardAxis)).ConstLines(0), Nevron.Chart.NAxisConstLine).Value = W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).AssexGraficoMin - 1000.0
+                                                        CType(cuboidArray.StripGrafico.Charts(0).Axis(CType(2, Nevron.Chart.StandardAxis)).ConstLines(0), Nevron.Chart.NAxisConstLine).Value = MelriZaCommonModule.FormStates(windowIndex).AssexGraficoMin - 1000.0
                                                     End If
                                                 Catch ex As Exception
                                                     CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
@@ -2609,14 +2609,14 @@ DownloadDone:
                                         cuboidArray.ripristina_colore_ex_breakpoint_attivo_in_Grid()
                                     End If
 
-                                    W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).LastDato1_Grid = "no"
-                                    W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).LastDato2_Grid = "no"
-                                    W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).Lastr_trovato = 0
-                                    W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).Lastc_trovato = 0
+                                    MelriZaCommonModule.FormStates(windowIndex).LastDato1_Grid = "no"
+                                    MelriZaCommonModule.FormStates(windowIndex).LastDato2_Grid = "no"
+                                    MelriZaCommonModule.FormStates(windowIndex).Lastr_trovato = 0
+                                    MelriZaCommonModule.FormStates(windowIndex).Lastc_trovato = 0
                                     If currentControl.TwoDChartType > 0 Then
-                                        If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).SymbolClearingStatus = False Then
-                                            W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).SymbolClearingStatus = True
-                                            W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).LastDato_Graph = "no"
+                                        If MelriZaCommonModule.FormStates(windowIndex).SymbolClearingStatus = False Then
+                                            MelriZaCommonModule.FormStates(windowIndex).SymbolClearingStatus = True
+                                            MelriZaCommonModule.FormStates(windowIndex).LastDato_Graph = "no"
 
                                             If cuboidArray.StripGrafico.Labels.Count = 2 Then
                                                 If cuboidArray.StripGrafico.Labels(0).Text <> "" Then
@@ -2627,7 +2627,7 @@ DownloadDone:
                                             With cuboidArray.StripGrafico.Charts(0)
                                                 If .Axes.Count > 2 Then
                                                     If .Axis(CType(2, Nevron.Chart.StandardAxis)).ConstLines.Count > 0 Then
-                                                        CType(.Axis(CType(2, Nevron.Chart.StandardAxis)).ConstLines(0), Nevron.Chart.NAxisConstLine).Value = W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).AssexGraficoMin - 1000.0
+                                                        CType(.Axis(CType(2, Nevron.Chart.StandardAxis)).ConstLines(0), Nevron.Chart.NAxisConstLine).Value = MelriZaCommonModule.FormStates(windowIndex).AssexGraficoMin - 1000.0
                                                     End If
                                                 End If
                                             End With
@@ -2648,14 +2648,14 @@ DownloadDone:
 
                             Case 6
                                 If App.KnobControl.KnobController.HasCalibrationPassword(currentControl) Then
-                                    Dim pot As MelriZa.Controllo_tipo_potenziometro = W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(currentControl.windowindex).FindPotentiometer(currentControl.MyKeyInCollection, found)
+                                    Dim pot As MelriZa.Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(currentControl.windowindex).FindPotentiometer(currentControl.MyKeyInCollection, found)
                                     Select Case pot.PotArrayType
 
                                         Case 2, 4, 62, 64
                                             ReadReferenceChannelValue(currentControl, pot, channelValue, pot.BreakPoint1_ReferenceChannel)
                                             bp1Value = channelValue
                                             If pot.lastdato1 <> "no" Then
-                                                If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).Loaded = True Then
+                                                If MelriZaCommonModule.FormStates(windowIndex).Loaded = True Then
                                                     HighlightActiveCell(currentControl, pot, pot.MySideGrid, windowIndex, controlId, bp1Value, bp2Value)
                                                 End If
                                             End If
@@ -2683,8 +2683,8 @@ DownloadDone:
                                                         pot.ultimaRigaModificata = 0
                                                         pot.ultimaColonnaModificata = 0
                                                         If pot.MySideGrid.Visible = False Then
-                                                            W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(windowIndex).UpdatePotentiometerDisplay(True, currentControl, -1, False, True, True)
-                                                            W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
+                                                            MelriZaCommonModule.ItemControllers(windowIndex).UpdatePotentiometerDisplay(True, currentControl, -1, False, True, True)
+                                                            MelriZaCommonModule.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
                                                         End If
                                                     End If
                                                 End If
@@ -2694,7 +2694,7 @@ DownloadDone:
                                             ' marker is "no", that is after at least one good read
                                             ' of both channels.
                                             If pot.lastdato1 <> "no" And pot.lastdato2 <> "no" Then
-                                                If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).Loaded = True Then
+                                                If MelriZaCommonModule.FormStates(windowIndex).Loaded = True Then
                                                     HighlightActiveCell(currentControl, pot, pot.MySideGrid, windowIndex, controlId, bp1Value, bp2Value)
                                                 End If
                                             End If
@@ -2745,7 +2745,7 @@ DownloadDone:
 
                 CalneZa.EvneZa.RicavaVariabiliFormule(deviceDataset, formulaVariables, Trim(control.StoreDescriptorName))
 
-                Dim limits As TalvaLor.ECTLimitsClass = New TalvaLor.ECTLimitsClass(AppContext.AppContext.CommChannels(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.GridFilterService, AppContext.AppContext.LanguageCode, W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName)
+                Dim limits As TalvaLor.ECTLimitsClass = New TalvaLor.ECTLimitsClass(AppContext.AppContext.CommChannels(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.GridFilterService, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName)
                 If limits.Leggi_valori_formula_on_line(CType(AppContext.AppContext.MainMenuForm, Form).Text, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), ownerForm, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, control.DbMisCompleto_get(), 1, formulaVariables) Then
                     Dim minValue, maxValue As Double
 
@@ -2774,7 +2774,7 @@ DownloadDone:
 
         End If
         If pot.LimitBasedCalibrationScalings = True And pot.LimitsData = False Then
-            Dim limits As TalvaLor.ECTLimitsClass = New TalvaLor.ECTLimitsClass(AppContext.AppContext.CommChannels(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.GridFilterService, AppContext.AppContext.LanguageCode, W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName)
+            Dim limits As TalvaLor.ECTLimitsClass = New TalvaLor.ECTLimitsClass(AppContext.AppContext.CommChannels(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.GridFilterService, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName)
 
             ' Indexes 0 to 30 allow LimitType up to 20, because ApplyLimitScaling also reads
             ' LimitType + 10.
@@ -2872,10 +2872,10 @@ LimitsDone:
     Public Function HasDuplicateVariable() As Boolean
         Dim duplicate As Boolean
         duplicate = False
-        For Each windowControls As System.Collections.Generic.Dictionary(Of Integer, TalvaLor.CtrlWinClass) In W7kHE9rWcbWLx9JQ3mTM.AppState.ControlCache.Values
+        For Each windowControls As System.Collections.Generic.Dictionary(Of Integer, TalvaLor.CtrlWinClass) In MelriZaCommonModule.ControlCache.Values
             For Each firstControl As TalvaLor.CtrlWinClass In windowControls.Values
                 If firstControl.tipo = 6 Then
-                    For Each otherWindowControls As System.Collections.Generic.Dictionary(Of Integer, TalvaLor.CtrlWinClass) In W7kHE9rWcbWLx9JQ3mTM.AppState.ControlCache.Values
+                    For Each otherWindowControls As System.Collections.Generic.Dictionary(Of Integer, TalvaLor.CtrlWinClass) In MelriZaCommonModule.ControlCache.Values
                         For Each secondControl As TalvaLor.CtrlWinClass In otherWindowControls.Values
                             If secondControl.MyKeyInCollection <> firstControl.MyKeyInCollection Then
                                 If secondControl.tipo = firstControl.tipo And secondControl.DbMisCompleto_get.ToUpper = firstControl.DbMisCompleto_get.ToUpper And SameVariableAddress(secondControl.VarAddressAndSize, firstControl.VarAddressAndSize) = True Then
@@ -2902,7 +2902,7 @@ Done:
         If first.VarSource.Type = second.VarSource.Type Then
             Select Case first.VarSource.Type
                 Case CType(1, CalneZa.ECTConst.AddressType)
-                    Return first.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).ReadOnlyAddressValue = second.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).ReadOnlyAddressValue
+                    Return first.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue = second.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue
 
                 Case CType(2, CalneZa.ECTConst.AddressType)
                     Return first.VarSource.StaticTableIndex = second.VarSource.StaticTableIndex
@@ -2924,15 +2924,15 @@ Done:
         hasPotentiometer = False
         hasEditable = False
 
-        For windowIndex As Integer = 0 To UBound(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates)
-            If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(windowIndex).Loaded Then
-                For Each currentControl As TalvaLor.CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.AppState.ControlCache(windowIndex).Values
+        For windowIndex As Integer = 0 To UBound(MelriZaCommonModule.FormStates)
+            If MelriZaCommonModule.FormStates(windowIndex).Loaded Then
+                For Each currentControl As TalvaLor.CtrlWinClass In MelriZaCommonModule.ControlCache(windowIndex).Values
                     If currentControl.tipo = 6 Then
                         hasPotentiometer = True
                         If App.KnobControl.KnobController.HasCalibrationPassword(currentControl) And currentControl.CtrlAggiornabile And currentControl.RisultatoUltimaLettura And currentControl.StoreToCalibration1Enable And currentControl.StoreMapVisibility Then
 
                             Dim found As Boolean
-                            Dim pot As MelriZa.Controllo_tipo_potenziometro = W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(currentControl.windowindex).FindPotentiometer(currentControl.MyKeyInCollection, found)
+                            Dim pot As MelriZa.Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(currentControl.windowindex).FindPotentiometer(currentControl.MyKeyInCollection, found)
                             If pot.ReadOnlyCalibration = False Then
                                 hasEditable = True
                                 Exit For
@@ -2962,17 +2962,17 @@ Done:
                         If typeRows.Length = 1 Then
                             Dim messageArgs As String() = {control.StoreDescriptorName.Trim, control.CustomTitle.Trim & " (" & control.CustomDescription.Trim & ")", CStr(typeRows(0).Item("ID")).Trim}
                             Dim messageResult As MsgBoxResult
-                            messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageCode, W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName, MsgBoxStyle.OkOnly, 37, messageArgs)
+                            messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 37, messageArgs)
 
                             control.StoreDescriptorName = CType(typeRows(0).Item("ID"), String)
-                            W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(windowIndex).Modified(True)
+                            MelriZaCommonModule.ItemControllers(windowIndex).Modified(True)
                         Else
                             Dim messageArgs As String() = {control.StoreDescriptorName.Trim, control.CustomTitle.Trim & " (" & control.CustomDescription.Trim & ")"}
                             Dim messageResult As MsgBoxResult
-                            messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageCode, W7kHE9rWcbWLx9JQ3mTM.AppState.OperatorName, MsgBoxStyle.OkOnly, 38, messageArgs)
+                            messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 38, messageArgs)
 
                             control.StoreDescriptorName = ""
-                            W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(windowIndex).Modified(True)
+                            MelriZaCommonModule.ItemControllers(windowIndex).Modified(True)
 
                         End If
                     End If

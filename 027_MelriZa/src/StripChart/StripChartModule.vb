@@ -77,7 +77,7 @@ Namespace StripChart
 
                 Dim I As Integer
 
-                For Each ctrlWin As CtrlWinClass In AdRXgerWoo3VOqwfiRPt.ControlCache(_windowIndex).Values
+                For Each ctrlWin As CtrlWinClass In MelriZaCommonModule.ControlCache(_windowIndex).Values
 
                     With ctrlWin
 
@@ -224,7 +224,7 @@ Namespace StripChart
                 ' Without forceExit the layout is restored only when the window is actually in
                 ' strip chart mode. Otherwise only the handlers above are detached and the active
                 ' flag cleared.
-                If forceExit Or AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then
+                If forceExit Or MelriZaCommonModule.FormStates(_windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then
 
                     _owner.ContentPanel.RollToolBar_R.Enabled = False
                     _owner.ContentPanel.RollToolBar_R.Visible = False
@@ -232,7 +232,7 @@ Namespace StripChart
 
                     ' After this switch, UpdateLegendPadding and ResizeChart, which run only in
                     ' strip chart mode, no longer touch the hidden chart.
-                    AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY
+                    MelriZaCommonModule.FormStates(_windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY
 
                     'disattiva log
                     StopLogging()
@@ -266,9 +266,9 @@ Namespace StripChart
 
                     _owner.RefreshLayout(True, True)
 
-                    AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
+                    MelriZaCommonModule.FormStates(_windowIndex).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
 
-                    AdRXgerWoo3VOqwfiRPt.ItemControllers(_windowIndex).Modified(True)
+                    MelriZaCommonModule.ItemControllers(_windowIndex).Modified(True)
 
                 End If
 
@@ -283,7 +283,7 @@ Namespace StripChart
 
                 ' Padding is kept only in strip chart mode; the one-second timer and the Layout
                 ' event also call this at other times.
-                If (AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART) Then
+                If (MelriZaCommonModule.FormStates(_windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART) Then
 
                     Dim AltezzaLegenda As Integer = 0
                     Dim LarghezzaLegenda As Integer = 0
@@ -403,7 +403,7 @@ Namespace StripChart
 
                 Linear = CType(LinearAxis.ScaleConfigurator, NLinearScaleConfigurator)
                 ' The X axis label font follows the window zoom factor.
-                Linear.LabelStyle.TextStyle = New NTextStyle(New System.Drawing.Font(Linear.LabelStyle.TextStyle.FontStyle.Name, GetCustomFontSize(AdRXgerWoo3VOqwfiRPt.ZoomFactor)))
+                Linear.LabelStyle.TextStyle = New NTextStyle(New System.Drawing.Font(Linear.LabelStyle.TextStyle.FontStyle.Name, GetCustomFontSize(MelriZaCommonModule.ZoomFactor)))
 
                 _chart.Axis(StandardAxis.PrimaryX).ScaleConfigurator = Linear
 
@@ -423,11 +423,11 @@ Namespace StripChart
                     ' side. LayoutTracks later sets their ranges, anchors and final visibility.
                     _series(ChartRef).RightAxis = _chart.Axes.AddCustomAxis(AxisOrientation.Vertical, AxisDockZone.FrontRight)
                     ' In multi-track mode both axes start visible whatever the channel flags say.
-                    _series(ChartRef).RightAxis.Visible = ((ctrlWin.RightAxisIsVisible Or AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Multiple_Track_Count > 1))
+                    _series(ChartRef).RightAxis.Visible = ((ctrlWin.RightAxisIsVisible Or MelriZaCommonModule.FormStates(_windowIndex).Multiple_Track_Count > 1))
 
 
                     _series(ChartRef).LeftAxis = _chart.Axes.AddCustomAxis(AxisOrientation.Vertical, AxisDockZone.FrontLeft)
-                    _series(ChartRef).LeftAxis.Visible = ((ctrlWin.LeftAxisIsVisible Or AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Multiple_Track_Count > 1))
+                    _series(ChartRef).LeftAxis.Visible = ((ctrlWin.LeftAxisIsVisible Or MelriZaCommonModule.FormStates(_windowIndex).Multiple_Track_Count > 1))
 
 
                     ' Detached from the shared primary Y axis so each channel keeps its own scale.
@@ -519,7 +519,7 @@ Namespace StripChart
 
                 ApplicationRuntime.PollingModule.WaitForPendingWorker()
 
-                AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Modifica_Abilitata = True
+                MelriZaCommonModule.FormStates(_windowIndex).Modifica_Abilitata = True
 
                 Dim _modifica_ammessa As Boolean = AppContext.AppContext.Q8PrxqlCDJL
                 ' Q8PrxqlCDJL is forced to True only for the duration of the modal dialog and then
@@ -530,14 +530,14 @@ Namespace StripChart
 
                 AppContext.AppContext.Q8PrxqlCDJL = _modifica_ammessa
 
-                AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Modifica_Abilitata = False
+                MelriZaCommonModule.FormStates(_windowIndex).Modifica_Abilitata = False
 
                 ' Leaving and re-entering strip chart mode rebuilds the channel list, scales,
                 ' series, legend and log from the edited properties. ExitStripChartMode(False)
                 ' does the full teardown only while the window is in strip chart mode.
                 ExitStripChartMode(False)
 
-                EnterDisplayMode(True, AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Multiple_Track)
+                EnterDisplayMode(True, MelriZaCommonModule.FormStates(_windowIndex).Multiple_Track)
 
                 AppContext.AppContext.fZmrxgv2bml = InStripChartLoggingOld
 
@@ -599,7 +599,7 @@ Namespace StripChart
             Private Sub ZoomOut()
 
                 ' Zooming out stops once the width reaches the full ChartSecondInterval.
-                If CType(ChartControl.Tag, Short) >= AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartSecondInterval Then
+                If CType(ChartControl.Tag, Short) >= MelriZaCommonModule.FormStates(_windowIndex).ChartSecondInterval Then
                     Return
                 End If
 
@@ -614,10 +614,10 @@ Namespace StripChart
                 ' straight to the full interval. With a power-of-two interval such as 64, 16
                 ' becomes 32 and 32 becomes 64. With an interval of 100, 30 doubles to 60 and then
                 ' jumps to 100.
-                If newTag > AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartSecondInterval Then
-                    newTag = CShort(AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartSecondInterval)
-                ElseIf newTag > AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartSecondInterval / 2 Then
-                    newTag = CShort(AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartSecondInterval)
+                If newTag > MelriZaCommonModule.FormStates(_windowIndex).ChartSecondInterval Then
+                    newTag = CShort(MelriZaCommonModule.FormStates(_windowIndex).ChartSecondInterval)
+                ElseIf newTag > MelriZaCommonModule.FormStates(_windowIndex).ChartSecondInterval / 2 Then
+                    newTag = CShort(MelriZaCommonModule.FormStates(_windowIndex).ChartSecondInterval)
                 End If
 
                 Dim scale1 As Double = newTag
@@ -661,22 +661,22 @@ Namespace StripChart
 
                     ' Multi-track needs more than one series; with a single series every click
                     ' lands in the single-track branch.
-                    If AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Multiple_Track = False And ChartControl.Charts(0).Series.Count > 1 Then
+                    If MelriZaCommonModule.FormStates(_windowIndex).Multiple_Track = False And ChartControl.Charts(0).Series.Count > 1 Then
 
-                        AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Multiple_Track = True
+                        MelriZaCommonModule.FormStates(_windowIndex).Multiple_Track = True
                         ' A count above 1 is what makes LayoutTracks split the chart height into
                         ' one band per series.
-                        AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Multiple_Track_Count = CountActiveChannels()
+                        MelriZaCommonModule.FormStates(_windowIndex).Multiple_Track_Count = CountActiveChannels()
                         ShowMultiTrackChart()
                     Else
-                        AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Multiple_Track = False
-                        AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Multiple_Track_Count = 1
+                        MelriZaCommonModule.FormStates(_windowIndex).Multiple_Track = False
+                        MelriZaCommonModule.FormStates(_windowIndex).Multiple_Track_Count = 1
                         ShowSingleTrackChart()
                     End If
 
                     _stripChartActive = True
 
-                    AdRXgerWoo3VOqwfiRPt.ItemControllers(_windowIndex).Modified(True)
+                    MelriZaCommonModule.ItemControllers(_windowIndex).Modified(True)
 
                     AppContext.AppContext.fZmrxgv2bml = loggingEnabled
 
@@ -689,7 +689,7 @@ Namespace StripChart
                 If CalibrationTools.ActivateWindowByIndex(_windowIndex) = False Then Exit Sub
 
                 ' The current interval is loaded first so the list can preselect it.
-                StripChartTimer.LastVisibleIndex = CShort(AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartSecondInterval)
+                StripChartTimer.LastVisibleIndex = CShort(MelriZaCommonModule.FormStates(_windowIndex).ChartSecondInterval)
 
                 Dim i As Short
                 Dim ValoreSelezionato As Boolean
@@ -757,7 +757,7 @@ Namespace StripChart
                     StripChartTimer.LastVisibleIndex = CShort(Val(intervalList.ListContainer_SelectedString(0)))
                     intervalList.Dispose()
 
-                    AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartSecondInterval = StripChartTimer.LastVisibleIndex
+                    MelriZaCommonModule.FormStates(_windowIndex).ChartSecondInterval = StripChartTimer.LastVisibleIndex
 
                     ' EnforceMinimumSize re-sizes and re-lays out the chart. The new width takes
                     ' effect on the next AppendDataPoints, which builds the X view from
@@ -765,7 +765,7 @@ Namespace StripChart
                     ResetTimeWindow()
                     EnforceMinimumSize()
 
-                    AdRXgerWoo3VOqwfiRPt.ItemControllers(_windowIndex).Modified(True)
+                    MelriZaCommonModule.ItemControllers(_windowIndex).Modified(True)
 
                     AppContext.AppContext.fZmrxgv2bml = loggingEnabled
 
@@ -802,7 +802,7 @@ Namespace StripChart
 
                 ' Re-selecting the current side returns at once, so it neither marks the window
                 ' modified nor forces a relayout.
-                If AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartLegendDockMode = PanelDockMode.Top Then Exit Sub
+                If MelriZaCommonModule.FormStates(_windowIndex).ChartLegendDockMode = PanelDockMode.Top Then Exit Sub
 
                 ' The four dock items act as a radio group kept by hand; each handler must clear
                 ' the other three.
@@ -811,12 +811,12 @@ Namespace StripChart
                 _owner.ContentPanel.LegendDockModeBottom.Checked = False
                 _owner.ContentPanel.LegendDockModeLeft.Checked = False
 
-                AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartLegendDockMode = PanelDockMode.Top
-                _legend.DockMode = CType(AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartLegendDockMode, PanelDockMode)
+                MelriZaCommonModule.FormStates(_windowIndex).ChartLegendDockMode = PanelDockMode.Top
+                _legend.DockMode = CType(MelriZaCommonModule.FormStates(_windowIndex).ChartLegendDockMode, PanelDockMode)
                 ' Top and bottom legends wrap horizontally and side legends stack in columns;
                 ' CreateLegend makes the same choice when the legend is rebuilt.
                 _legend.Data.ExpandMode = LegendExpandMode.HorzWrap
-                AdRXgerWoo3VOqwfiRPt.ItemControllers(_windowIndex).Modified(True)
+                MelriZaCommonModule.ItemControllers(_windowIndex).Modified(True)
 
                 ' The chart padding must move with the legend to its new side, or the plot would
                 ' lie under it.
@@ -827,17 +827,17 @@ Namespace StripChart
 
             Public Sub OnLegendRightClick(ByVal b As Object, ByVal e As System.EventArgs)
 
-                If AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartLegendDockMode = PanelDockMode.Right Then Exit Sub
+                If MelriZaCommonModule.FormStates(_windowIndex).ChartLegendDockMode = PanelDockMode.Right Then Exit Sub
 
                 _owner.ContentPanel.LegendDockModeTop.Checked = False
                 _owner.ContentPanel.LegendDockModeRight.Checked = True
                 _owner.ContentPanel.LegendDockModeBottom.Checked = False
                 _owner.ContentPanel.LegendDockModeLeft.Checked = False
 
-                AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartLegendDockMode = PanelDockMode.Right
-                _legend.DockMode = CType(AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartLegendDockMode, PanelDockMode)
+                MelriZaCommonModule.FormStates(_windowIndex).ChartLegendDockMode = PanelDockMode.Right
+                _legend.DockMode = CType(MelriZaCommonModule.FormStates(_windowIndex).ChartLegendDockMode, PanelDockMode)
                 _legend.Data.ExpandMode = LegendExpandMode.ColsOnly
-                AdRXgerWoo3VOqwfiRPt.ItemControllers(_windowIndex).Modified(True)
+                MelriZaCommonModule.ItemControllers(_windowIndex).Modified(True)
 
                 UpdateLegendPadding()
 
@@ -846,17 +846,17 @@ Namespace StripChart
 
             Public Sub OnLegendBottomClick(ByVal b As Object, ByVal e As System.EventArgs)
 
-                If AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartLegendDockMode = PanelDockMode.Bottom Then Exit Sub
+                If MelriZaCommonModule.FormStates(_windowIndex).ChartLegendDockMode = PanelDockMode.Bottom Then Exit Sub
 
                 _owner.ContentPanel.LegendDockModeTop.Checked = False
                 _owner.ContentPanel.LegendDockModeRight.Checked = False
                 _owner.ContentPanel.LegendDockModeBottom.Checked = True
                 _owner.ContentPanel.LegendDockModeLeft.Checked = False
 
-                AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartLegendDockMode = PanelDockMode.Bottom
-                _legend.DockMode = CType(AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartLegendDockMode, PanelDockMode)
+                MelriZaCommonModule.FormStates(_windowIndex).ChartLegendDockMode = PanelDockMode.Bottom
+                _legend.DockMode = CType(MelriZaCommonModule.FormStates(_windowIndex).ChartLegendDockMode, PanelDockMode)
                 _legend.Data.ExpandMode = LegendExpandMode.HorzWrap
-                AdRXgerWoo3VOqwfiRPt.ItemControllers(_windowIndex).Modified(True)
+                MelriZaCommonModule.ItemControllers(_windowIndex).Modified(True)
 
                 UpdateLegendPadding()
 
@@ -865,17 +865,17 @@ Namespace StripChart
 
             Public Sub OnLegendLeftClick(ByVal b As Object, ByVal e As System.EventArgs)
 
-                If AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartLegendDockMode = PanelDockMode.Left Then Exit Sub
+                If MelriZaCommonModule.FormStates(_windowIndex).ChartLegendDockMode = PanelDockMode.Left Then Exit Sub
 
                 _owner.ContentPanel.LegendDockModeTop.Checked = False
                 _owner.ContentPanel.LegendDockModeRight.Checked = False
                 _owner.ContentPanel.LegendDockModeBottom.Checked = False
                 _owner.ContentPanel.LegendDockModeLeft.Checked = True
 
-                AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartLegendDockMode = PanelDockMode.Left
-                _legend.DockMode = CType(AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartLegendDockMode, PanelDockMode)
+                MelriZaCommonModule.FormStates(_windowIndex).ChartLegendDockMode = PanelDockMode.Left
+                _legend.DockMode = CType(MelriZaCommonModule.FormStates(_windowIndex).ChartLegendDockMode, PanelDockMode)
                 _legend.Data.ExpandMode = LegendExpandMode.ColsOnly
-                AdRXgerWoo3VOqwfiRPt.ItemControllers(_windowIndex).Modified(True)
+                MelriZaCommonModule.ItemControllers(_windowIndex).Modified(True)
 
                 UpdateLegendPadding()
 
@@ -914,7 +914,7 @@ Namespace StripChart
 
                     ' Zoom starts from the full interval; ZoomIn and ZoomOut then keep the current
                     ' width in Tag.
-                    ChartControl.Tag = AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartSecondInterval
+                    ChartControl.Tag = MelriZaCommonModule.FormStates(_windowIndex).ChartSecondInterval
 
                 Else
 
@@ -928,7 +928,7 @@ Namespace StripChart
                     _snapshotMode = False
 
                     'ricrea strip chart con modalita' selezionata prima della pausa
-                    If AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Multiple_Track = True Then
+                    If MelriZaCommonModule.FormStates(_windowIndex).Multiple_Track = True Then
                         ShowMultiTrackChart()
                     Else
                         ShowSingleTrackChart()
@@ -982,7 +982,7 @@ Namespace StripChart
                 ' In strip chart mode this leaves it. From plain display mode the two False values
                 ' reach EnterDisplayMode as showMessages and Multi.
                 RefreshModeDisplay(False, False)
-                AdRXgerWoo3VOqwfiRPt.ItemControllers(_windowIndex).Modified(True)
+                MelriZaCommonModule.ItemControllers(_windowIndex).Modified(True)
 
             End Sub
 
@@ -997,7 +997,7 @@ Namespace StripChart
 
                 ' The always-true formula "1=1" replaces the always-false "1=2" armed in
                 ' InitializeLogging, and this is what fires the snapshot trigger.
-                _owner.Log.triggerModeLogging.SetFormula(AppContext.AppContext.e73rSdhZloG, AdRXgerWoo3VOqwfiRPt.IsGridVisible, "1=1", True, AppContext.AppContext.oOurSFLjMId)
+                _owner.Log.triggerModeLogging.SetFormula(AppContext.AppContext.e73rSdhZloG, MelriZaCommonModule.IsGridVisible, "1=1", True, AppContext.AppContext.oOurSFLjMId)
 
                 _lastSnapshotTick = System.Environment.TickCount
 
@@ -1005,7 +1005,7 @@ Namespace StripChart
 
             Private Sub OnToolBarMouseDown(ByVal b As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
 
-                AdRXgerWoo3VOqwfiRPt.ItemControllers(_windowIndex).OnAreaMouseDown(b, e)
+                MelriZaCommonModule.ItemControllers(_windowIndex).OnAreaMouseDown(b, e)
 
             End Sub
 
@@ -1028,10 +1028,10 @@ Namespace StripChart
                 ' Nothing is checked or added when the database file is missing.
                 If File.Exists(AppContext.AppContext.DeviceCatalog.CleanMultiDeviceSuffix(var_store)) Then
 
-                    If AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).setCurrentDtb(AppContext.AppContext.e73rSdhZloG, AppContext.AppContext.NoIrxUlxllk, var_store, AppContext.AppContext.DeviceCatalog) Then
+                    If MelriZaCommonModule.FormStates(_windowIndex).setCurrentDtb(AppContext.AppContext.e73rSdhZloG, AppContext.AppContext.NoIrxUlxllk, var_store, AppContext.AppContext.DeviceCatalog) Then
 
                         Dim x As System.Data.DataTable
-                        x = AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels")
+                        x = MelriZaCommonModule.FormStates(_windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels")
 
                         Dim TmpInt As Short = CShort(Val(x.Columns.Count))
                         Dim i As Integer
@@ -1048,9 +1048,9 @@ Namespace StripChart
 
                     If HasMin = False Or HasMax = False Then
 
-                        If AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).setCurrentDtb(AppContext.AppContext.e73rSdhZloG, AppContext.AppContext.NoIrxUlxllk, var_store, AppContext.AppContext.DeviceCatalog) Then
+                        If MelriZaCommonModule.FormStates(_windowIndex).setCurrentDtb(AppContext.AppContext.e73rSdhZloG, AppContext.AppContext.NoIrxUlxllk, var_store, AppContext.AppContext.DeviceCatalog) Then
 
-                            Dim x As System.Data.DataTable = AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels")
+                            Dim x As System.Data.DataTable = MelriZaCommonModule.FormStates(_windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels")
 
                             If HasMin = False Then x.Columns.Add(AggiungiCampo("MinGraph", 7, Nothing))
 
@@ -1078,8 +1078,8 @@ Namespace StripChart
                     ' sizes above 255.
                     Limit_MINIMUM_ING = 0
 
-                    If ctrlWin.VarAddressAndSize.VarSource.CustomSize(AdRXgerWoo3VOqwfiRPt.IsGridVisible) >= 0 Then
-                        Limit_MAXIMUM_ING = MAXBYTEWORD(CByte(ctrlWin.VarAddressAndSize.VarSource.CustomSize(AdRXgerWoo3VOqwfiRPt.IsGridVisible)))
+                    If ctrlWin.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) >= 0 Then
+                        Limit_MAXIMUM_ING = MAXBYTEWORD(CByte(ctrlWin.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)))
 
                     ElseIf ctrlWin.DtbNByte >= 0 Then
                         Limit_MAXIMUM_ING = MAXBYTEWORD(CByte(ctrlWin.DtbNByte))
@@ -1090,11 +1090,11 @@ Namespace StripChart
 
                     If System.IO.File.Exists(AppContext.AppContext.DeviceCatalog.CleanMultiDeviceSuffix(ctrlWin.DbMisCompleto_get())) Then
 
-                        If AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).setCurrentDtb(AppContext.AppContext.e73rSdhZloG, AppContext.AppContext.NoIrxUlxllk, ctrlWin.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
+                        If MelriZaCommonModule.FormStates(_windowIndex).setCurrentDtb(AppContext.AppContext.e73rSdhZloG, AppContext.AppContext.NoIrxUlxllk, ctrlWin.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
 
-                            Dim x As System.Data.DataTable = AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels")
+                            Dim x As System.Data.DataTable = MelriZaCommonModule.FormStates(_windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels")
 
-                            Dim Dv As DataView = AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).CurrentChannelBaseView(AppContext.AppContext.o0hrSL7E6iM(0).ECTCommObj.DevIDVAR(ctrlWin.DbMisBasePuro_get()).ElfOriented)
+                            Dim Dv As DataView = MelriZaCommonModule.FormStates(_windowIndex).CurrentChannelBaseView(AppContext.AppContext.o0hrSL7E6iM(0).ECTCommObj.DevIDVAR(ctrlWin.DbMisBasePuro_get()).ElfOriented)
 
                             Dim foundRows As DataRowView()
 
@@ -1122,7 +1122,7 @@ Namespace StripChart
                                 End If
 
                                 If x.Columns.Contains("Open") Then
-                                    If AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted Then
+                                    If MelriZaCommonModule.FormStates(_windowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted Then
                                         rowFilter = rowFilter & " AND (Open = True)"
                                     End If
                                 End If
@@ -1140,7 +1140,7 @@ Namespace StripChart
                                 Dim rowFilter As String
                                 rowFilter = "TabAdr=" & Str(ctrlWin.VarAddressAndSize.VarSource.StaticTableIndex)
                                 If x.Columns.Contains("Open") Then
-                                    If AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted Then
+                                    If MelriZaCommonModule.FormStates(_windowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted Then
                                         rowFilter = rowFilter & " AND (Open = True)"
                                     End If
                                 End If
@@ -1181,8 +1181,8 @@ Namespace StripChart
                                 If Limit_MAXIMUM_ING - Limit_MINIMUM_ING < 0.01 Then
                                     Limit_MINIMUM_ING = 0
 
-                                    If ctrlWin.VarAddressAndSize.VarSource.CustomSize(AdRXgerWoo3VOqwfiRPt.IsGridVisible) >= 0 Then
-                                        Limit_MAXIMUM_ING = MAXBYTEWORD(CByte(ctrlWin.VarAddressAndSize.VarSource.CustomSize(AdRXgerWoo3VOqwfiRPt.IsGridVisible)))
+                                    If ctrlWin.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) >= 0 Then
+                                        Limit_MAXIMUM_ING = MAXBYTEWORD(CByte(ctrlWin.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)))
 
                                     ElseIf ctrlWin.DtbNByte >= 0 Then
                                         Limit_MAXIMUM_ING = MAXBYTEWORD(CByte(ctrlWin.DtbNByte))
@@ -1268,7 +1268,7 @@ Namespace StripChart
 
                 Dim channelCount As Short
 
-                For Each ctrl As CtrlWinClass In AdRXgerWoo3VOqwfiRPt.ControlCache(_windowIndex).Values
+                For Each ctrl As CtrlWinClass In MelriZaCommonModule.ControlCache(_windowIndex).Values
 
                     With ctrl
 
@@ -1284,7 +1284,7 @@ Namespace StripChart
                             Case Else
                                 If showMessages = True Then
                                     Dim messageArgs As String() = {}
-                                    Dim ris As MsgBoxResult = DialogService.MessageBoxHelper.ds6rLSUjkf5(AppContext.AppContext.e73rSdhZloG, AppContext.AppContext.Eh2rxEFPYyi, AppContext.AppContext.SBFrxTS5Y8Q, AdRXgerWoo3VOqwfiRPt.OperatorName, MsgBoxStyle.OkOnly, 58, messageArgs)
+                                    Dim ris As MsgBoxResult = DialogService.MessageBoxHelper.ds6rLSUjkf5(AppContext.AppContext.e73rSdhZloG, AppContext.AppContext.Eh2rxEFPYyi, AppContext.AppContext.SBFrxTS5Y8Q, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 58, messageArgs)
                                 End If
 
                                 Return False
@@ -1301,7 +1301,7 @@ Namespace StripChart
                     If showMessages = True Then
 
                         Dim messageArgs As String() = {Str(CType(12, Byte))}
-                        Dim ris As MsgBoxResult = DialogService.MessageBoxHelper.ds6rLSUjkf5(AppContext.AppContext.e73rSdhZloG, AppContext.AppContext.Eh2rxEFPYyi, AppContext.AppContext.SBFrxTS5Y8Q, AdRXgerWoo3VOqwfiRPt.OperatorName, MsgBoxStyle.OkOnly, 59, messageArgs)
+                        Dim ris As MsgBoxResult = DialogService.MessageBoxHelper.ds6rLSUjkf5(AppContext.AppContext.e73rSdhZloG, AppContext.AppContext.Eh2rxEFPYyi, AppContext.AppContext.SBFrxTS5Y8Q, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 59, messageArgs)
 
                     End If
 
@@ -1348,7 +1348,7 @@ Namespace StripChart
                 _owner.ContentPanel.LegendDockModeBottom.Checked = False
                 _owner.ContentPanel.LegendDockModeLeft.Checked = False
 
-                Select Case AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartLegendDockMode
+                Select Case MelriZaCommonModule.FormStates(_windowIndex).ChartLegendDockMode
                     Case PanelDockMode.Top
                         _owner.ContentPanel.LegendDockModeTop.Checked = True
                     Case PanelDockMode.Right
@@ -1378,7 +1378,7 @@ Namespace StripChart
 
                 ' Set before the steps below because ResizeChart and UpdateLegendPadding do
                 ' nothing outside strip chart mode.
-                AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
+                MelriZaCommonModule.FormStates(_windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
 
                 ResetTimeWindow()
 
@@ -1401,12 +1401,12 @@ Namespace StripChart
                 ' EditProperties as the stored Multiple_Track.
                 If Multi = True Then
 
-                    AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Multiple_Track_Count = CountActiveChannels()
+                    MelriZaCommonModule.FormStates(_windowIndex).Multiple_Track_Count = CountActiveChannels()
                     ShowMultiTrackChart()
 
                 Else
 
-                    AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Multiple_Track_Count = 1
+                    MelriZaCommonModule.FormStates(_windowIndex).Multiple_Track_Count = 1
 
                     ShowSingleTrackChart()
 
@@ -1503,7 +1503,7 @@ Namespace StripChart
 
                 ' The always-false formula "1=2" keeps the trigger idle until OnSnapshotClick
                 ' switches it to "1=1".
-                _owner.Log.triggerModeLogging.SetFormula(AppContext.AppContext.e73rSdhZloG, AdRXgerWoo3VOqwfiRPt.IsGridVisible, "1=2", True, AppContext.AppContext.oOurSFLjMId)
+                _owner.Log.triggerModeLogging.SetFormula(AppContext.AppContext.e73rSdhZloG, MelriZaCommonModule.IsGridVisible, "1=2", True, AppContext.AppContext.oOurSFLjMId)
 
                 _owner.Log.triggerModeLogging_sBefore = 32
 
@@ -1598,7 +1598,7 @@ Namespace StripChart
                 Dim formaSetupLog_AutoSaveIntervalValue_txt As String = "0"
                 Dim formaSetupLog_StopAndRestartIntervalValue_txt As String = "0"
 
-                AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).StatoLogEnable_StripChart = True
+                MelriZaCommonModule.FormStates(_windowIndex).StatoLogEnable_StripChart = True
 
                 Dim sef As MelriZa.LogClass.LogParameters
 
@@ -1662,7 +1662,7 @@ Namespace StripChart
 
                 End If
 
-                AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).StatoLogEnable_StripChart = False
+                MelriZaCommonModule.FormStates(_windowIndex).StatoLogEnable_StripChart = False
 
             End Sub
 
@@ -1759,7 +1759,7 @@ Namespace StripChart
                 '-------------------------------------------
 
                 Linear = CType(LinearAxis.ScaleConfigurator, NLinearScaleConfigurator)
-                Linear.LabelStyle.TextStyle = New NTextStyle(New System.Drawing.Font(Linear.LabelStyle.TextStyle.FontStyle.Name, GetCustomFontSize(AdRXgerWoo3VOqwfiRPt.ZoomFactor)))
+                Linear.LabelStyle.TextStyle = New NTextStyle(New System.Drawing.Font(Linear.LabelStyle.TextStyle.FontStyle.Name, GetCustomFontSize(MelriZaCommonModule.ZoomFactor)))
 
                 _chart.Axis(StandardAxis.PrimaryX).ScaleConfigurator = Linear
 
@@ -1772,9 +1772,9 @@ Namespace StripChart
                     ChartRef = I - 1
 
                     _series(ChartRef).RightAxis = _chart.Axes.AddCustomAxis(AxisOrientation.Vertical, AxisDockZone.FrontRight)
-                    _series(ChartRef).RightAxis.Visible = ((ctrlWin.RightAxisIsVisible Or AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Multiple_Track_Count > 1))
+                    _series(ChartRef).RightAxis.Visible = ((ctrlWin.RightAxisIsVisible Or MelriZaCommonModule.FormStates(_windowIndex).Multiple_Track_Count > 1))
                     _series(ChartRef).LeftAxis = _chart.Axes.AddCustomAxis(AxisOrientation.Vertical, AxisDockZone.FrontLeft)
-                    _series(ChartRef).LeftAxis.Visible = ((ctrlWin.LeftAxisIsVisible Or AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Multiple_Track_Count > 1))
+                    _series(ChartRef).LeftAxis.Visible = ((ctrlWin.LeftAxisIsVisible Or MelriZaCommonModule.FormStates(_windowIndex).Multiple_Track_Count > 1))
                     _series(ChartRef).Series.DisplayOnAxis(StandardAxis.PrimaryY, False)
                     _series(ChartRef).Series.DisplayOnAxis(_series(ChartRef).RightAxis.AxisId, True)
 
@@ -1809,7 +1809,7 @@ Namespace StripChart
 
                 ' Single-track mode places all axes over the full height and sets both margin
                 ' flags.
-                If AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Multiple_Track_Count = 1 Then
+                If MelriZaCommonModule.FormStates(_windowIndex).Multiple_Track_Count = 1 Then
 
                     x1 = 0
                     x2 = 100
@@ -1833,7 +1833,7 @@ Namespace StripChart
                     Dim rightAxis As Boolean = ctrlWin.RightAxisIsVisible
                     Dim leftAxis As Boolean = ctrlWin.LeftAxisIsVisible
 
-                    If AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Multiple_Track_Count > 1 Then
+                    If MelriZaCommonModule.FormStates(_windowIndex).Multiple_Track_Count > 1 Then
 
                         If ChartRef = 0 Then
                             x1 = 0
@@ -1856,7 +1856,7 @@ Namespace StripChart
 
                     ' Axis titles are shown only in multi-track mode, where each band needs its
                     ' own label.
-                    If AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Multiple_Track_Count = 1 Then
+                    If MelriZaCommonModule.FormStates(_windowIndex).Multiple_Track_Count = 1 Then
                         titolo = ""
                     Else
                         titolo = GetChannelTitle(ctrlWin)
@@ -1870,7 +1870,7 @@ Namespace StripChart
                     ' In single-track mode an axis is shown only when the caller's flag and the
                     ' channel's own axis flag are both set. In multi-track mode both axes are
                     ' always shown.
-                    If AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Multiple_Track_Count = 1 Then
+                    If MelriZaCommonModule.FormStates(_windowIndex).Multiple_Track_Count = 1 Then
                         _series(ChartRef).RightAxis.Visible = (leftmarginVisible And rightAxis)
                     Else
                         _series(ChartRef).RightAxis.Visible = True
@@ -1879,7 +1879,7 @@ Namespace StripChart
                     _series(ChartRef).LeftAxis.View = New NRangeAxisView(New NRange1DD(ctrlWin.Custom_TEXTCONTROL_LimMinimum_ING_scaled, ctrlWin.Custom_TEXTCONTROL_LimMaximum_ING_scaled), Not ctrlWin.GraphAutomaticMinimum, Not ctrlWin.GraphAutomaticMaximum)
                     ConfigureAxis(_series(ChartRef).LeftAxis, AxisDockZone.FrontLeft, leftmargin, x1, x2, titolo, InColor, leftAxis, rightMargin)
 
-                    If AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Multiple_Track_Count = 1 Then
+                    If MelriZaCommonModule.FormStates(_windowIndex).Multiple_Track_Count = 1 Then
                         _series(ChartRef).LeftAxis.Visible = (rightmarginVisible And leftAxis)
                     Else
                         _series(ChartRef).LeftAxis.Visible = True
@@ -1897,7 +1897,7 @@ Namespace StripChart
 
                 ' Multi-track layout always keeps its axes; only single-track hides them when they
                 ' would not fit.
-                If AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Multiple_Track = True Then
+                If MelriZaCommonModule.FormStates(_windowIndex).Multiple_Track = True Then
 
                     LayoutTracks(True, True)
 
@@ -1958,7 +1958,7 @@ Namespace StripChart
 
                 CountActiveChannels = 0
 
-                For Each ctrlC As CtrlWinClass In AdRXgerWoo3VOqwfiRPt.ControlCache(_windowIndex).Values
+                For Each ctrlC As CtrlWinClass In MelriZaCommonModule.ControlCache(_windowIndex).Values
 
                     If ctrlC.CtrlAggiornabile = True Then
                         CountActiveChannels = CountActiveChannels + 1
@@ -1972,7 +1972,7 @@ Namespace StripChart
             Public Sub ResizeChart()
 
                 ' The chart is laid out only while it is shown.
-                If AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Sottomodalita_comunicazione <> MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then Exit Sub
+                If MelriZaCommonModule.FormStates(_windowIndex).Sottomodalita_comunicazione <> MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then Exit Sub
 
                 ChartControl.Top = _owner.ContentPanel.RollToolBar_R.Height
                 ChartControl.Left = 0
@@ -2014,7 +2014,7 @@ Namespace StripChart
                 ' X values are seconds since the reference tick kCeraFEvBTv. A tick difference of
                 ' 12500 gives 12.5, and with a 64 s interval the view then runs from -51.5 to
                 ' 12.5.
-                Rott_Main_Time = (currentTick - AdRXgerWoo3VOqwfiRPt.kCeraFEvBTv) / 1000
+                Rott_Main_Time = (currentTick - MelriZaCommonModule.kCeraFEvBTv) / 1000
 
                 ' Set the visible range
                 Dim ChartIndex As Integer
@@ -2022,7 +2022,7 @@ Namespace StripChart
                 ChartIndex = 0
 
                 ' The view always ends at the newest sample and spans exactly ChartSecondInterval.
-                ChartControl.Charts(ChartIndex).Axis(StandardAxis.PrimaryX).View = New NRangeAxisView(New NRange1DD(Rott_Main_Time - AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartSecondInterval, Rott_Main_Time), True, True)
+                ChartControl.Charts(ChartIndex).Axis(StandardAxis.PrimaryX).View = New NRangeAxisView(New NRange1DD(Rott_Main_Time - MelriZaCommonModule.FormStates(_windowIndex).ChartSecondInterval, Rott_Main_Time), True, True)
 
                 Dim controlId As Integer
                 Dim found As Boolean
@@ -2060,7 +2060,7 @@ Namespace StripChart
                                 ' the front, so the line still reaches the left edge. The point
                                 ' just added is always newer than that limit, so the loop never
                                 ' empties the series.
-                                Do Until CType(CType(DirectCast(.Series(ChartRef), NLineSeries).XValues, NDataSeries(Of Double))(0), Double) >= Rott_Main_Time - AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartSecondInterval - 0.5
+                                Do Until CType(CType(DirectCast(.Series(ChartRef), NLineSeries).XValues, NDataSeries(Of Double))(0), Double) >= Rott_Main_Time - MelriZaCommonModule.FormStates(_windowIndex).ChartSecondInterval - 0.5
                                     DirectCast(.Series(ChartRef), NLineSeries).RemoveDataPointAt(0)
                                 Loop
 
@@ -2096,7 +2096,7 @@ Namespace StripChart
 
             Public Sub ResetTimeWindow()
 
-                Dim scale1 As Double = AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartSecondInterval
+                Dim scale1 As Double = MelriZaCommonModule.FormStates(_windowIndex).ChartSecondInterval
 
                 Dim viewBegin As Double = -scale1
                 Dim viewEnd As Double = 0
@@ -2161,7 +2161,7 @@ Namespace StripChart
 
                 ' Acts as a toggle between display and strip chart mode; any other mode only marks
                 ' the window modified.
-                Select Case AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).Sottomodalita_comunicazione
+                Select Case MelriZaCommonModule.FormStates(_windowIndex).Sottomodalita_comunicazione
 
                     Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
 
@@ -2175,7 +2175,7 @@ Namespace StripChart
 
                 End Select
 
-                AdRXgerWoo3VOqwfiRPt.ItemControllers(_windowIndex).Modified(True)
+                MelriZaCommonModule.ItemControllers(_windowIndex).Modified(True)
 
             End Sub
 
@@ -2669,7 +2669,7 @@ Namespace StripChart
                 'LABELS & TITLES OF AXIS FONT SIZES
                 '-------------------------------------------
 
-                assi.LabelStyle.TextStyle = New NTextStyle(New Font("Arial", GetCustomFontSize(AdRXgerWoo3VOqwfiRPt.ZoomFactor)), inColor)
+                assi.LabelStyle.TextStyle = New NTextStyle(New Font("Arial", GetCustomFontSize(MelriZaCommonModule.ZoomFactor)), inColor)
 
                 assi.LabelStyle.Angle = New NScaleLabelAngle(90)
                 assi.LabelStyle.Offset = New NLength(-1)
@@ -2677,7 +2677,7 @@ Namespace StripChart
 
                 assi.Title.Text = axisTitle
 
-                assi.Title.TextStyle = New NTextStyle(New Font("Arial", GetCustomFontSize(AdRXgerWoo3VOqwfiRPt.ZoomFactor)), inColor)
+                assi.Title.TextStyle = New NTextStyle(New Font("Arial", GetCustomFontSize(MelriZaCommonModule.ZoomFactor)), inColor)
 
                 If marginVisible = True Then
                     assi.Title.Angle = New NScaleLabelAngle(90)
@@ -2863,7 +2863,7 @@ Namespace StripChart
                         .Text = Stringa
                         .MarkShape = LegendMarkShape.Rectangle
                         .MarkFillStyle = New NColorFillStyle(ColorFromInt)
-                        .TextStyle.FontStyle = New NFontStyle(AppContext.AppContext.hkprSChWqov.Font.FontFamily.Name, GetCustomFontSize(AdRXgerWoo3VOqwfiRPt.ZoomFactor))
+                        .TextStyle.FontStyle = New NFontStyle(AppContext.AppContext.hkprSChWqov.Font.FontFamily.Name, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
 
                     End With
 
@@ -2883,9 +2883,9 @@ Namespace StripChart
                 whichLegend.Header.Text = ilchartLegendTitolo
                 ' In manual mode the items come only from FillLegend, not from the chart's series.
                 whichLegend.Mode = LegendMode.Manual
-                whichLegend.DockMode = CType(AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartLegendDockMode, PanelDockMode)
+                whichLegend.DockMode = CType(MelriZaCommonModule.FormStates(_windowIndex).ChartLegendDockMode, PanelDockMode)
 
-                Select Case AdRXgerWoo3VOqwfiRPt.FormStates(_windowIndex).ChartLegendDockMode
+                Select Case MelriZaCommonModule.FormStates(_windowIndex).ChartLegendDockMode
 
                     Case PanelDockMode.Bottom, PanelDockMode.Top
                         whichLegend.Data.ExpandMode = LegendExpandMode.HorzWrap

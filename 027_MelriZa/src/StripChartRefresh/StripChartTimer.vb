@@ -6,19 +6,19 @@ Namespace StripChartRefresh
         Public LastVisibleIndex As Short
 
         ''' <summary>
-        ''' Elapsed time runs from AppState.StripChartStartTick, e.g. 2500 ms gives 2.5 s; every
+        ''' Elapsed time runs from MelriZaCommonModule.StripChartStartTick, e.g. 2500 ms gives 2.5 s; every
         ''' loaded strip-chart window with at least one object is reset and then set to that value.
         ''' </summary>
         Public Sub UpdateStripChartTimes()
             Dim index As Short
-            Dim elapsedMilliseconds As Double = My.Computer.Clock.TickCount - W7kHE9rWcbWLx9JQ3mTM.AppState.StripChartStartTick
+            Dim elapsedMilliseconds As Double = My.Computer.Clock.TickCount - MelriZaCommonModule.StripChartStartTick
             Dim elapsedSeconds As Double = elapsedMilliseconds / 1000
-            For index = 0 To UBound(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates, 1)
-                If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).Loaded Then
-                    If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).QuantitaOggettiFinestra > 0 Then
-                        If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then
-                            W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(index).ScreenHelper.ResetTimeAxis()
-                            W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(index).ScreenHelper.UpdateTimeAxis(elapsedSeconds)
+            For index = 0 To UBound(MelriZaCommonModule.FormStates, 1)
+                If MelriZaCommonModule.FormStates(index).Loaded Then
+                    If MelriZaCommonModule.FormStates(index).QuantitaOggettiFinestra > 0 Then
+                        If MelriZaCommonModule.FormStates(index).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then
+                            MelriZaCommonModule.ItemControllers(index).ScreenHelper.ResetTimeAxis()
+                            MelriZaCommonModule.ItemControllers(index).ScreenHelper.UpdateTimeAxis(elapsedSeconds)
                         End If
                     End If
                 End If
@@ -32,10 +32,10 @@ Namespace StripChartRefresh
         Public Sub RefreshSingleStripChart()
             Dim index As Short
             Dim stripChartCount As Short = 0
-            For index = 0 To UBound(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates, 1)
-                If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).Loaded Then
-                    If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).QuantitaOggettiFinestra > 0 Then
-                        If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(index).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then
+            For index = 0 To UBound(MelriZaCommonModule.FormStates, 1)
+                If MelriZaCommonModule.FormStates(index).Loaded Then
+                    If MelriZaCommonModule.FormStates(index).QuantitaOggettiFinestra > 0 Then
+                        If MelriZaCommonModule.FormStates(index).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then
                             stripChartCount += 1
                         End If
                     End If
@@ -43,7 +43,7 @@ Namespace StripChartRefresh
             Next
             If stripChartCount = 1 Then
                 ' Set right before the update, so that call shows an elapsed time near zero.
-                W7kHE9rWcbWLx9JQ3mTM.AppState.StripChartStartTick = My.Computer.Clock.TickCount
+                MelriZaCommonModule.StripChartStartTick = My.Computer.Clock.TickCount
                 UpdateStripChartTimes()
             End If
         End Sub

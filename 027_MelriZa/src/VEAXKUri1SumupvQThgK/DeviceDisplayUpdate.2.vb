@@ -58,7 +58,7 @@ Namespace VEAXKUri1SumupvQThgK
                         amm -= _selectedIndexes.Count
                     End If
                     Dim kkk = _selectedIndexes(amm)
-                    For Each pippo As CtrlWinClass In AppState.ControlCache(ActualUserID).Values
+                    For Each pippo As CtrlWinClass In MelriZaCommonModule.ControlCache(ActualUserID).Values
                         If pippo.CtrlAggiornabile Then
                             If pippo.OrdineScritturaPerLogStoreEChart = kkk Then
                                 ' Heights are summed only for rows that come before e in the
@@ -152,7 +152,7 @@ Namespace VEAXKUri1SumupvQThgK
                     ' font, and the item is marked as modified.
                     If e.Fonte.Size > 0 And e.Fonte.Name <> "" Then
                     Else
-                        e.Fonte = New Font(AppState.FontControlliVirtuali.Name, AppState.FontControlliVirtuali.Size)
+                        e.Fonte = New Font(MelriZaCommonModule.FontControlliVirtuali.Name, MelriZaCommonModule.FontControlliVirtuali.Size)
                         Modified(True)
                     End If
 
@@ -264,7 +264,7 @@ Namespace VEAXKUri1SumupvQThgK
                                 Case 8 << 6, 12 << 6, 16 << 6, 20 << 6
                                     ' The byte count is the larger of the two sizes, capped at 8.
                                     ' Example: sizes 2 and 4 give 4; sizes 12 and 4 give 8.
-                                    formatoDefault = EvneZa.DeterminaFormatDefaultCanale(e.DtbELFVarType, e.CustomConversionANDType, MathModule.MinOfInt(MathModule.MaxOfInt(e.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible), e.DtbNByte), 8))
+                                    formatoDefault = EvneZa.DeterminaFormatDefaultCanale(e.DtbELFVarType, e.CustomConversionANDType, MathModule.MinOfInt(MathModule.MaxOfInt(e.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), e.DtbNByte), 8))
                                     If e.CustomFormat = "" Then e.CustomFormat = formatoDefault
                             End Select
 
@@ -830,8 +830,8 @@ Namespace VEAXKUri1SumupvQThgK
                     ' Equal foreground and background would make the value unreadable, so both are
                     ' replaced with the application defaults and stored in e.
                     If e.CustomValueForecolor = e.CustomValueBackcolor Then
-                        e.CustomValueForecolor = AppState.CellPadding
-                        e.CustomValueBackcolor = AppState.CellSpacing
+                        e.CustomValueForecolor = MelriZaCommonModule.CellPadding
+                        e.CustomValueBackcolor = MelriZaCommonModule.CellSpacing
                     End If
                     SetForeColor(e, e.CustomValueForecolor)
                     SetBackColor(e, e.CustomValueBackcolor)

@@ -15,7 +15,7 @@ Namespace VEAXKUri1SumupvQThgK
         ''' </summary>
         Public Sub ResetDevices(b As String, Optional e As Boolean = False)
             Dim i As Boolean = False
-            For Each obj As CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.AppState.ControlCache(ScreenIndex).Values
+            For Each obj As CtrlWinClass In MelriZaCommonModule.ControlCache(ScreenIndex).Values
                 If (b = "" Or b = obj.DbMisBasePuro) Then ResetDevice(obj, e, i)
             Next
 
@@ -75,7 +75,7 @@ Namespace VEAXKUri1SumupvQThgK
                     Dim str3 As String = ""
                     Dim str4 As String = ""
 
-                    Dim obj As W7kHE9rWcbWLx9JQ3mTM.AppState.ColumnSetting
+                    Dim obj As MelriZaCommonModule.ColumnSetting
                     obj = LineConfigs(iElf)
 
                     ' Colours start from the item's current ones. A branch that assigns no colour
@@ -95,7 +95,7 @@ Namespace VEAXKUri1SumupvQThgK
 
                             ' In this state the text uses a blank separator and no "!" marks, and
                             ' the colours are left as they are.
-                            If (App.DeviceStatus.CalibrationTools.IsLocked Or W7kHE9rWcbWLx9JQ3mTM.AppState.IsFormPending Or W7kHE9rWcbWLx9JQ3mTM.AppState.IsLoaded) Then
+                            If (App.DeviceStatus.CalibrationTools.IsLocked Or MelriZaCommonModule.IsFormPending Or MelriZaCommonModule.IsLoaded) Then
 
                                 Dim SeparatoreFittizioInModRunning As String = "   "
                                 str1 = ""
@@ -125,7 +125,7 @@ Namespace VEAXKUri1SumupvQThgK
                                     str6 = ""
                                     str5 = "?"
                                 End If
-                                If (W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible) Then
+                                If (MelriZaCommonModule.IsGridVisible) Then
 
                                     ' If the static table address is not OK, the item is always
                                     ' shown in yellow and red, with the str5 marker in the text.
@@ -158,7 +158,7 @@ Namespace VEAXKUri1SumupvQThgK
 
 
                                         Dim SeparatoreFittizio As String
-                                        If (App.DeviceStatus.CalibrationTools.IsLocked Or W7kHE9rWcbWLx9JQ3mTM.AppState.IsFormPending Or W7kHE9rWcbWLx9JQ3mTM.AppState.IsLoaded) Then
+                                        If (App.DeviceStatus.CalibrationTools.IsLocked Or MelriZaCommonModule.IsFormPending Or MelriZaCommonModule.IsLoaded) Then
                                             SeparatoreFittizio = "   "
                                         Else
                                             SeparatoreFittizio = "<->"
@@ -389,7 +389,7 @@ Namespace VEAXKUri1SumupvQThgK
         Public Sub MarkSwitchedDevices()
 
 
-            For Each obj As CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.AppState.ControlCache(ScreenIndex).Values
+            For Each obj As CtrlWinClass In MelriZaCommonModule.ControlCache(ScreenIndex).Values
                 Select Case obj.tipo
                     ' Only control types 11 and 2 are toggled and set to switch status 2. All
                     ' other types are left untouched.

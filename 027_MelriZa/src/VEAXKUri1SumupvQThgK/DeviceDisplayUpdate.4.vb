@@ -25,7 +25,7 @@ Partial Friend Class DeviceDisplayUpdate
         ' is touched.
         If (PollingModule.UseAsyncReads And PollingModule.ScanStage <> 2) Then Return
 
-        For Each CtrlMsg In AppState.ControlCache(CInt(windowindex)).Values
+        For Each CtrlMsg In MelriZaCommonModule.ControlCache(CInt(windowindex)).Values
 
             ' These are fresh per control because the focus search below may clear them for this
             ' control alone.
@@ -39,7 +39,7 @@ Partial Friend Class DeviceDisplayUpdate
             If CtrlMsg.tipo <> TalvaLor.MiscEnum.TipoControllo.Grafico Then
                 ' A frozen window authorizes every non-chart control whatever the edit permissions
                 ' are.
-                If (AppState.FormStates(CInt(windowindex)).Frozen = True) Then
+                If (MelriZaCommonModule.FormStates(CInt(windowindex)).Frozen = True) Then
                     CtrlMsg.Autorizzato = True
                 Else
                     Select Case CtrlMsg.tipo
@@ -83,15 +83,15 @@ Partial Friend Class DeviceDisplayUpdate
                                     ' application ID. If that other control has focus, this one
                                     ' stops sending and drops its forced default, so only the
                                     ' focused control drives the variable.
-                                    If windowindex <> CalibrationTools.ActiveWindowIndex Or AppState.FormStates(CInt(windowindex)).Oggetto_focusato <> CtrlMsg.ID Then
-                                        For Each ObjGroup As Dictionary(Of Integer, TalvaLor.CtrlWinClass) In AppState.ControlCache.Values
+                                    If windowindex <> CalibrationTools.ActiveWindowIndex Or MelriZaCommonModule.FormStates(CInt(windowindex)).Oggetto_focusato <> CtrlMsg.ID Then
+                                        For Each ObjGroup As Dictionary(Of Integer, TalvaLor.CtrlWinClass) In MelriZaCommonModule.ControlCache.Values
                                             For Each CtrlMsgPot As TalvaLor.CtrlWinClass In ObjGroup.Values
                                                 If (CtrlMsgPot.MyKeyInCollection <> CtrlMsg.MyKeyInCollection) Then
                                                     If (CtrlMsgPot.tipo = TalvaLor.MiscEnum.TipoControllo.Potenziometro) Then
-                                                        If (CtrlMsgPot.VarAddressAndSize.VarSource.FullAddressProperty(AppState.IsGridVisible).ReadOnlyAddressValue = CtrlMsg.VarAddressAndSize.VarSource.FullAddressProperty(AppState.IsGridVisible).ReadOnlyAddressValue) Then
+                                                        If (CtrlMsgPot.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue = CtrlMsg.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue) Then
                                                             ' VERIFICA SE POT HA FOCUS, se lo ha non togliele enable JOG
                                                             If AppContext.AppContext.MainForms(0).ECTCommObj.DevIDVAR(CtrlMsgPot.DbMisBasePuro_get).AskBaseCANId_Application_IDEFI = AppContext.AppContext.MainForms(0).ECTCommObj.DevIDVAR(CtrlMsg.DbMisBasePuro_get).AskBaseCANId_Application_IDEFI Then
-                                                                If CtrlMsgPot.windowindex = CalibrationTools.ActiveWindowIndex And AppState.FormStates(CInt(CtrlMsgPot.windowindex)).Oggetto_focusato = CtrlMsgPot.ID Then
+                                                                If CtrlMsgPot.windowindex = CalibrationTools.ActiveWindowIndex And MelriZaCommonModule.FormStates(CInt(CtrlMsgPot.windowindex)).Oggetto_focusato = CtrlMsgPot.ID Then
                                                                     SpedisciPotAbilitato = False
                                                                     ForzaZeroAutoGenerato = 0
                                                                     ' Exit For leaves only the inner loop. The remaining
@@ -155,7 +155,7 @@ Partial Friend Class DeviceDisplayUpdate
                                         ' Reinterprets the raw value as two's complement. With
                                         ' CustomSize 2, ingressomax is 65536 and raw 65535 (at
                                         ' least 32768) becomes -1.
-                                        ingressomax = KnobController.PowerOf(256, CShort(CtrlMsg.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible)))
+                                        ingressomax = KnobController.PowerOf(256, CShort(CtrlMsg.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)))
                                         If (ValorePotenziometroIng_Scal1_BINARIO >= ingressomax / 2) Then
                                             ValorePotenziometroIng_Scal1_BINARIO = ValorePotenziometroIng_Scal1_BINARIO - ingressomax
                                         End If
@@ -271,7 +271,7 @@ Partial Friend Class DeviceDisplayUpdate
                                     dblValore_Scaled = CtrlMsg.CustomScaling.IngOrigToScaledIng_X_Single(CSng(dblValore_Scaled))
                                 Else
                                     dblValore_Scaled = CtrlMsg.Valore_ULONG_DaDevice ' valore col quale verrà aggiornato grafico..
-                                    dblValore_Scaled = CtrlMsg.CustomScaling.Bintoing_X(ForcePositive(dblValore_Scaled, CtrlMsg.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible), IsSigned(CtrlMsg.CustomConversionANDType)), CtrlMsg.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible), IsSigned(CtrlMsg.CustomConversionANDType))
+                                    dblValore_Scaled = CtrlMsg.CustomScaling.Bintoing_X(ForcePositive(dblValore_Scaled, CtrlMsg.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), IsSigned(CtrlMsg.CustomConversionANDType)), CtrlMsg.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), IsSigned(CtrlMsg.CustomConversionANDType))
                                 End If
                                 CtrlMsg.Dato_ING_Scaled = dblValore_Scaled
                                 dbl_valore_stringa = NUM_to_STRINGA_formato(CtrlMsg.Dato_ING_Scaled, CtrlMsg.CustomFormat)
@@ -283,7 +283,7 @@ Partial Friend Class DeviceDisplayUpdate
                                     dblValore_Scaled = CtrlMsg.CustomScaling.IngOrigToScaledIng_X_Single(CSng(dblValore_Scaled))
                                 Else
                                     dblValore_Scaled = CtrlMsg.Valore_ULONG_DaDevice
-                                    dblValore_Scaled = CtrlMsg.CustomScaling.Bintoing_X(ForcePositive(dblValore_Scaled, CtrlMsg.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible), IsSigned(CtrlMsg.CustomConversionANDType)), CtrlMsg.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible), IsSigned(CtrlMsg.CustomConversionANDType))
+                                    dblValore_Scaled = CtrlMsg.CustomScaling.Bintoing_X(ForcePositive(dblValore_Scaled, CtrlMsg.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), IsSigned(CtrlMsg.CustomConversionANDType)), CtrlMsg.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), IsSigned(CtrlMsg.CustomConversionANDType))
                                 End If
                                 CtrlMsg.Dato_ING_Scaled = dblValore_Scaled
                                 Select Case CtrlMsg.CustomFormat
@@ -315,7 +315,7 @@ Partial Friend Class DeviceDisplayUpdate
 
                     ' Only display and calibration submodes update widgets here. Strip chart mode
                     ' is handled once after the loop.
-                    If AppState.FormStates(CInt(windowindex)).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY Or AppState.FormStates(CInt(windowindex)).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+                    If MelriZaCommonModule.FormStates(CInt(windowindex)).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY Or MelriZaCommonModule.FormStates(CInt(windowindex)).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
 
                         Select Case CtrlMsg.tipo
                             Case TalvaLor.MiscEnum.TipoControllo.Potenziometro
@@ -364,7 +364,7 @@ Partial Friend Class DeviceDisplayUpdate
                                         ' the computed raw value. Without this check every refresh
                                         ' would write and then block in the read-back loop below.
                                         If (CtrlMsg.Valore_ULONG_DaDevice <> pot_decimalvalue_raw) Then
-                                            AppContext.AppContext.MainForms(0).ECTCommObj.WriteCAN_numero_versioni(CtrlMsg.DbMisBasePuro_get, CtrlMsg.VarAddressAndSize.VarSource.FullAddressProperty(AppState.IsGridVisible).ReadOnlyAddressValue, pot_decimalvalue_raw, CtrlMsg.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible), AppContext.AppContext.MainForms(0).ECTCommObj.DevIDVAR(CtrlMsg.DbMisBasePuro_get).LSBMSB)
+                                            AppContext.AppContext.MainForms(0).ECTCommObj.WriteCAN_numero_versioni(CtrlMsg.DbMisBasePuro_get, CtrlMsg.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue, pot_decimalvalue_raw, CtrlMsg.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.MainForms(0).ECTCommObj.DevIDVAR(CtrlMsg.DbMisBasePuro_get).LSBMSB)
 
                                             Dim byte_array(-1) As Byte
 
@@ -380,7 +380,7 @@ Partial Friend Class DeviceDisplayUpdate
 
                                             Do
                                                 ' questo e' un tentativo forzato di leggere indipendentemente dal secondo che passa se i dati sono o meno arrivati.....
-                                                AppContext.AppContext.MainForms(0).ECTCommObj.SCO_ReadDataCAN(True, CtrlMsg.DbMisBasePuro_get, CtrlMsg.VarAddressAndSize.VarSource.FullAddressProperty(AppState.IsGridVisible).ReadOnlyAddressValue, CtrlMsg.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible), OldCounter, dato_can, byte_array)
+                                                AppContext.AppContext.MainForms(0).ECTCommObj.SCO_ReadDataCAN(True, CtrlMsg.DbMisBasePuro_get, CtrlMsg.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue, CtrlMsg.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), OldCounter, dato_can, byte_array)
 
                                                 If ((My.Computer.Clock.TickCount - count) > 500) Then Exit Do
                                             Loop Until dato_can = pot_decimalvalue_raw
@@ -396,7 +396,7 @@ Partial Friend Class DeviceDisplayUpdate
                                                 Dim massimoigraph As Double = 0
 
                                                 If IsSigned(CtrlMsg.CustomConversionANDType) Then
-                                                    massimoigraph = KnobController.PowerOf(256, CShort(CtrlMsg.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible)))
+                                                    massimoigraph = KnobController.PowerOf(256, CShort(CtrlMsg.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)))
                                                     If (valore_grafico >= massimoigraph / 2) Then
                                                         valore_grafico = valore_grafico - massimoigraph
                                                     End If
@@ -622,8 +622,8 @@ Partial Friend Class DeviceDisplayUpdate
 
             ' This comparison runs for every control in the window, even charts and controls that
             ' are not updatable.
-            If AppState.ItemControllers(CInt(windowindex)).EditorsByKey.ContainsKey(CtrlMsg.MyKeyInCollection) Then
-                Dim AnalizzatoreTemp As MelriZa.ValueWriterClass = AppState.ItemControllers(CInt(windowindex)).EditorsByKey(CtrlMsg.MyKeyInCollection)
+            If MelriZaCommonModule.ItemControllers(CInt(windowindex)).EditorsByKey.ContainsKey(CtrlMsg.MyKeyInCollection) Then
+                Dim AnalizzatoreTemp As MelriZa.ValueWriterClass = MelriZaCommonModule.ItemControllers(CInt(windowindex)).EditorsByKey(CtrlMsg.MyKeyInCollection)
                 Dim EditFreedomTextBox As TextBox = AnalizzatoreTemp.EditFreedomTextBox
                 Dim EditFreedomSlider As MelriZa.Controllo_SliderDouble2 = AnalizzatoreTemp.EditFreedomSlider
                 Dim UGauge As MelriZa.Controllo_tipo_misura
@@ -675,7 +675,7 @@ Partial Friend Class DeviceDisplayUpdate
 
         Next
 
-        If AppState.FormStates(CInt(windowindex)).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then
+        If MelriZaCommonModule.FormStates(CInt(windowindex)).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then
             If PollingModule.ScanStage = 2 Then ChartPane.GiveMeStripChartValues()
         End If
 

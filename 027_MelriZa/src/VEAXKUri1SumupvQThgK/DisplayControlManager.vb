@@ -354,7 +354,7 @@ Partial Friend Class DisplayControlManager
                 ' column width times (MinOfInt of DisplayMode and the column count, minus 1), plus
                 ' 17. For example, 40 + 60 + 50 × (3 − 1) + 17 = 217 with DisplayMode 3 and four
                 ' columns.
-                Return (ECTPOT.MySideGrid.RowHeadersWidth + ECTPOT.MySideGrid.Columns(0).Width + ECTPOT.MySideGrid.Columns(ECTPOT.MySideGrid.Columns.Count - 1).Width * (MinOfInt(DisplaySettings.DisplayMode, ECTPOT.MySideGrid.Columns.Count) - 1)) + 17
+                Return (ECTPOT.MySideGrid.RowHeadersWidth + ECTPOT.MySideGrid.Columns(0).Width + ECTPOT.MySideGrid.Columns(ECTPOT.MySideGrid.Columns.Count - 1).Width * (MinOfInt(MelriZaCommonModule.DisplayMode, ECTPOT.MySideGrid.Columns.Count) - 1)) + 17
 
             ' Nothing converts to 0 for Integer, so non-potentiometer types get 0.
             Case Else : Return Nothing

@@ -14,18 +14,18 @@ Partial Friend Class DisplayController
         If e.Button = MouseButtons.Left Then
             ' Adding the picture box offset turns picture coordinates into coordinates on its
             ' parent.
-            If CalibrationTools.IsLocked And AppState.FormStates(FormIndex).Sottomodalita_comunicazione <> DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then ShowPopupAt(gLW5RSrSGkRMrniuSOLR.AppContext.MainForm, FrontPictureBox.Left + e.X, FrontPictureBox.Top + e.Y)
+            If CalibrationTools.IsLocked And MelriZaCommonModule.FormStates(FormIndex).Sottomodalita_comunicazione <> DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then ShowPopupAt(gLW5RSrSGkRMrniuSOLR.AppContext.MainForm, FrontPictureBox.Left + e.X, FrontPictureBox.Top + e.Y)
         End If
     End Sub
     Private Sub PictureMouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         If IsLocked = True Then Exit Sub
-        If CalibrationTools.IsLocked And AppState.FormStates(FormIndex).Sottomodalita_comunicazione <> DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+        If CalibrationTools.IsLocked And MelriZaCommonModule.FormStates(FormIndex).Sottomodalita_comunicazione <> DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
             MoveMarker(FrontPictureBox.Left + e.X, FrontPictureBox.Top + e.Y)
         End If
     End Sub
     Public Sub ShowPopupAt(ByVal owner As Form, ByVal x As Integer, ByVal y As Integer)
         ' A frozen window ignores placement.
-        If AppState.FormStates(FormIndex).Frozen = True Then Exit Sub
+        If MelriZaCommonModule.FormStates(FormIndex).Frozen = True Then Exit Sub
         Dim snappedX As Integer
         Dim snappedY As Integer
         ' Gestione del menu' con click destro
@@ -36,7 +36,7 @@ Partial Friend Class DisplayController
                     ' compatible; otherwise message 197 is shown and nothing changes.
                     If Not AllSelectedCompatible() Then
                         Dim messageArgs(-1) As String
-                        MessageBoxHelper.ShowMessage(gLW5RSrSGkRMrniuSOLR.AppContext.MainForm, gLW5RSrSGkRMrniuSOLR.AppContext.LanguageId, gLW5RSrSGkRMrniuSOLR.AppContext.MessageCatalog, AppState.OperatorName, MsgBoxStyle.Exclamation, 197, messageArgs)
+                        MessageBoxHelper.ShowMessage(gLW5RSrSGkRMrniuSOLR.AppContext.MainForm, gLW5RSrSGkRMrniuSOLR.AppContext.LanguageId, gLW5RSrSGkRMrniuSOLR.AppContext.MessageCatalog, MelriZaCommonModule.OperatorName, MsgBoxStyle.Exclamation, 197, messageArgs)
                         Exit Sub
                     End If
             End Select
@@ -51,7 +51,7 @@ Partial Friend Class DisplayController
         Select Case CalibrationTools.FlagBits
             Case 1
                 ' Edit mode is turned on before pasting so the window accepts the new items.
-                If AppState.FormStates(FormIndex).Modifica_Abilitata = False Then ToggleEditMode()
+                If MelriZaCommonModule.FormStates(FormIndex).Modifica_Abilitata = False Then ToggleEditMode()
                 If FormIndex = CalibrationTools.Offset Then
                     ' A move within the same window shifts the items in place instead of pasting
                     ' them.
@@ -61,26 +61,26 @@ Partial Friend Class DisplayController
                     ' A move from another window pastes copies here and then removes the originals
                     ' from the source window.
                     PasteSelectedControls(snappedX, snappedY, pastedKeys)
-                    AppState.ItemControllers(CalibrationTools.Offset).RemoveSelectedControls()
+                    MelriZaCommonModule.ItemControllers(CalibrationTools.Offset).RemoveSelectedControls()
                     ' Selects each pasted control by its key; with no pasted keys UBound is -1 and
                     ' the loop does nothing.
                     For keyIndex As Integer = 0 To UBound(pastedKeys)
-                        For Each ctrl In AppState.ControlCache(FormIndex).Values
+                        For Each ctrl In MelriZaCommonModule.ControlCache(FormIndex).Values
                             If ctrl.MyKeyInCollection = pastedKeys(keyIndex) Then ctrl.Selected = True : Exit For
                         Next
                     Next
                     RefreshSelection(3, False)
-                    AppState.ItemControllers(CalibrationTools.Offset).Modified(True)
+                    MelriZaCommonModule.ItemControllers(CalibrationTools.Offset).Modified(True)
                     CalibrationTools.ActivateWindowByIndex(FormIndex)
                 End If
             ' A copy leaves the source items in place but deselects them.
             Case 2
-                If AppState.FormStates(FormIndex).Modifica_Abilitata = False Then ToggleEditMode()
+                If MelriZaCommonModule.FormStates(FormIndex).Modifica_Abilitata = False Then ToggleEditMode()
                 Dim pastedKeys(-1) As String
                 PasteSelectedControls(snappedX, snappedY, pastedKeys)
-                AppState.ItemControllers(CalibrationTools.Offset).DeselectAll()
+                MelriZaCommonModule.ItemControllers(CalibrationTools.Offset).DeselectAll()
                 For keyIndex As Integer = 0 To UBound(pastedKeys)
-                    For Each ctrl In AppState.ControlCache(FormIndex).Values
+                    For Each ctrl In MelriZaCommonModule.ControlCache(FormIndex).Values
                         If ctrl.MyKeyInCollection = pastedKeys(keyIndex) Then ctrl.Selected = True : Exit For
                     Next
                 Next
@@ -91,8 +91,8 @@ Partial Friend Class DisplayController
                 ' list are cleared too, so neither window keeps a stale selection.
                 If FormIndex <> CalibrationTools.Offset Then
                     qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl = Nothing
-                    AppState.ItemControllers(CalibrationTools.Offset).PendingItems.Clear()
-                    AppState.ItemControllers(CalibrationTools.Offset).RefreshSelection(3, False)
+                    MelriZaCommonModule.ItemControllers(CalibrationTools.Offset).PendingItems.Clear()
+                    MelriZaCommonModule.ItemControllers(CalibrationTools.Offset).RefreshSelection(3, False)
                     CalibrationTools.ActivateWindowByIndex(FormIndex)
                 End If
         End Select
@@ -104,7 +104,7 @@ Partial Friend Class DisplayController
         If CalibrationTools.IsLocked = True Then Exit Sub
         If CalibrationTools.IsRunning = True Then Exit Sub
         ' gestione click destro
-        Select Case AppState.FormStates(FormIndex).Sottomodalita_comunicazione
+        Select Case MelriZaCommonModule.FormStates(FormIndex).Sottomodalita_comunicazione
             Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY, _
                  MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE
                 ResetPopupState()
@@ -122,7 +122,7 @@ Partial Friend Class DisplayController
         ' Clearing first keeps repeated builds from adding duplicate entries.
         menu.DropDownItems.Clear()
         Dim counts(-1) As FileCount
-        For Each ctrl In AppState.ControlCache(FormIndex).Values
+        For Each ctrl In MelriZaCommonModule.ControlCache(FormIndex).Values
             ' Controls of type 1 and controls without a data file are not counted.
             If ctrl.tipo = 1 Then Continue For
             If ctrl.DbMisCompleto_get() = "" Then Continue For
@@ -167,26 +167,26 @@ Partial Friend Class DisplayController
     Public Sub UpdateUndoRedoMenu()
         ' The named lookups below need a built menu.
         If ContentPanel.ContextMS.Items.Count = 0 Then Exit Sub
-        Select Case AppState.FormStates(FormIndex).Sottomodalita_comunicazione
+        Select Case MelriZaCommonModule.FormStates(FormIndex).Sottomodalita_comunicazione
             Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY, _
                  DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CONFIGURAZIONE_STAZIONE
-                If AppState.FormStates(FormIndex).Modifica_Abilitata = True Then
+                If MelriZaCommonModule.FormStates(FormIndex).Modifica_Abilitata = True Then
                     ' Index 0 is the empty first entry, so nothing can be undone there.
-                    If AppState.FormStates(FormIndex).OperationIndex = 0 Then
+                    If MelriZaCommonModule.FormStates(FormIndex).OperationIndex = 0 Then
                         'il primo elemento di operation table e` "empty"
                         ContentPanel.ContextMS.Items("WINEDITOR_POPUP_UNDO").Enabled() = False
                     End If
                     ' With counter 3 and index 1, both undo and redo are enabled; at index 3 redo
                     ' is disabled.
-                    If AppState.FormStates(FormIndex).OperationIndex < AppState.FormStates(FormIndex).OperationCounter Then
+                    If MelriZaCommonModule.FormStates(FormIndex).OperationIndex < MelriZaCommonModule.FormStates(FormIndex).OperationCounter Then
                         'le azioni che possono ancora essere ripetute sono nella tabella di ripristino
                         ContentPanel.ContextMS.Items("WINEDITOR_POPUP_REDO").Enabled() = True
                     End If
-                    If AppState.FormStates(FormIndex).OperationIndex = AppState.FormStates(FormIndex).OperationCounter Then
+                    If MelriZaCommonModule.FormStates(FormIndex).OperationIndex = MelriZaCommonModule.FormStates(FormIndex).OperationCounter Then
                         'non ci sono azioni che possono ancora essere ripetute
                         ContentPanel.ContextMS.Items("WINEDITOR_POPUP_REDO").Enabled() = False
                     End If
-                    If AppState.FormStates(FormIndex).OperationIndex > 0 Then
+                    If MelriZaCommonModule.FormStates(FormIndex).OperationIndex > 0 Then
                         'le azioni che possono ancora essere annullate sono nella tabella di ripristino
                         ContentPanel.ContextMS.Items("WINEDITOR_POPUP_UNDO").Enabled() = True
                     End If

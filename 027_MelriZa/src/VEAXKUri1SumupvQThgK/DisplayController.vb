@@ -54,10 +54,10 @@ Partial Friend Class DisplayController
 
     Private _closeButton As Button
 
-    Private _rangeMin As DisplayGlobals.FramedRectangle
-    Private _leftRect As DisplayGlobals.FramedRectangle
-    Private _bottomRect As DisplayGlobals.FramedRectangle
-    Private _rangeDefault As DisplayGlobals.FramedRectangle
+    Private _rangeMin As MelriZaCommonModule.FramedRectangle
+    Private _leftRect As MelriZaCommonModule.FramedRectangle
+    Private _bottomRect As MelriZaCommonModule.FramedRectangle
+    Private _rangeDefault As MelriZaCommonModule.FramedRectangle
 
     Private BackPictureBox As MelriZa.MyPictureBox
 
@@ -162,7 +162,7 @@ Partial Friend Class DisplayController
         Else
             _cachedWidth = ContentPanel.Width
             _cachedHeight = ContentPanel.Height
-            Select Case DisplayGlobals.FormStates(FormIndex).Sottomodalita_comunicazione
+            Select Case MelriZaCommonModule.FormStates(FormIndex).Sottomodalita_comunicazione
                 Case DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY
                     UpdateBackground()
                     ' Clearing ActiveControl and PendingItems first makes RefreshSelection treat
@@ -193,7 +193,7 @@ Partial Friend Class DisplayController
                     ' Controls of type 104 and 105 are stretched to the full usable height and
                     ' skipped. Any control of another type sets someChangeinctrlccfound, and only
                     ' then is the layout redone.
-                    For Each CC As CtrlWinClass In DisplayGlobals.ControlCache(FormIndex).Values
+                    For Each CC As CtrlWinClass In MelriZaCommonModule.ControlCache(FormIndex).Values
 
                         Select Case CC.tipo
 
@@ -243,7 +243,7 @@ Partial Friend Class DisplayController
         ' With the dot grid on, the tiled dot resource is shown when there is no custom image;
         ' otherwise the custom image is scaled. With the grid off, the image is stretched, or the
         ' panel falls back to the control colour with no image.
-        If DisplayGlobals.FormStates(FormIndex).Flag_disegna_puntini = True Then
+        If MelriZaCommonModule.FormStates(FormIndex).Flag_disegna_puntini = True Then
             If _backgroundImage Is Nothing Then
                 ContentPanel.BackgroundImage = My.Resources.puntino_modifica_W1
                 ContentPanel.BackgroundImageLayout = ImageLayout.Tile
@@ -266,7 +266,7 @@ Partial Friend Class DisplayController
     End Sub
 
     Public Sub UpdateStatusStrip()
-        If DisplayGlobals.FormStates(FormIndex).LogEnable = True Then
+        If MelriZaCommonModule.FormStates(FormIndex).LogEnable = True Then
 
             PutToolTip()
         Else
@@ -284,21 +284,21 @@ Partial Friend Class DisplayController
         ' The items are found by indexes held in CalibrationTools. They are shown only while
         ' logging is on, and the write icon is hidden whenever LogService.IsWriteEnabled is False.
         CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.RetryCount).Image = back_img
-        CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.RetryCount).Visible = DisplayGlobals.FormStates(FormIndex).LogEnable
+        CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.RetryCount).Visible = MelriZaCommonModule.FormStates(FormIndex).LogEnable
         If iuFauErhMHZQtTOM0FKF.LogService.IsWriteEnabled Then
             CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.DelayMilliseconds).Image = write_img
-            CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.DelayMilliseconds).Visible = DisplayGlobals.FormStates(FormIndex).LogEnable
+            CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.DelayMilliseconds).Visible = MelriZaCommonModule.FormStates(FormIndex).LogEnable
         Else
             CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.DelayMilliseconds).Visible = False
         End If
         CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.PollIntervalMs).Image = var_img
-        CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.PollIntervalMs).Visible = DisplayGlobals.FormStates(FormIndex).LogEnable
+        CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.PollIntervalMs).Visible = MelriZaCommonModule.FormStates(FormIndex).LogEnable
         CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Refresh()
 
 
-        Dim DataPath As String = Trim(DisplayGlobals.FormStates(FormIndex).Databasepath)
-        Dim DataName As String = Trim(DisplayGlobals.FormStates(FormIndex).DatabaseName)
-        Dim DataExt As String = Trim(DisplayGlobals.FormStates(FormIndex).DatabaseExtension)
+        Dim DataPath As String = Trim(MelriZaCommonModule.FormStates(FormIndex).Databasepath)
+        Dim DataName As String = Trim(MelriZaCommonModule.FormStates(FormIndex).DatabaseName)
+        Dim DataExt As String = Trim(MelriZaCommonModule.FormStates(FormIndex).DatabaseExtension)
         ' The extension must carry its own dot, since none is added. For example, "Data", "run1"
         ' and ".mdb" give "Data\run1.mdb".
         Dim fname As String = DataPath & "\" & DataName & DataExt
@@ -306,15 +306,15 @@ Partial Friend Class DisplayController
             ' The child window is cast to the NATIVE or METRO form depending on this setting.
             ' Pairing the setting with the other form type makes the cast throw.
             If WuHclxrwps53ID5blxbR.ActiveWindowProvider.IsCustomTextIdEnabled = False Then
-                CType(ChildForm, MelriZa.ChildForm_NATIVE).Icon = CalibrationTools.GetContainerIcon(DisplayGlobals.FormStates(FormIndex).ContainerType, fname, True, DisplayGlobals.FormStates(FormIndex).LogEnable)
+                CType(ChildForm, MelriZa.ChildForm_NATIVE).Icon = CalibrationTools.GetContainerIcon(MelriZaCommonModule.FormStates(FormIndex).ContainerType, fname, True, MelriZaCommonModule.FormStates(FormIndex).LogEnable)
             Else
-                CType(ChildForm, MelriZa.ChildForm_METRO).Icon = CalibrationTools.GetContainerIcon(DisplayGlobals.FormStates(FormIndex).ContainerType, fname, True, DisplayGlobals.FormStates(FormIndex).LogEnable)
+                CType(ChildForm, MelriZa.ChildForm_METRO).Icon = CalibrationTools.GetContainerIcon(MelriZaCommonModule.FormStates(FormIndex).ContainerType, fname, True, MelriZaCommonModule.FormStates(FormIndex).LogEnable)
             End If
         End If
 
-        If DisplayGlobals.FormStates(FormIndex).LogEnable Then
+        If MelriZaCommonModule.FormStates(FormIndex).LogEnable Then
             ' The flag is read from the controller registered for FormIndex in ItemControllers.
-            iuFauErhMHZQtTOM0FKF.LogService.ApplyFlag(DisplayGlobals.ItemControllers(FormIndex).IsFlagged)
+            iuFauErhMHZQtTOM0FKF.LogService.ApplyFlag(MelriZaCommonModule.ItemControllers(FormIndex).IsFlagged)
         End If
 
 
@@ -330,17 +330,17 @@ Partial Friend Class DisplayController
         ' If no updatable control is of type 6, nothing is selected.
         CalibrationTools.RenumberControlsOrder(FormIndex)
         _selectedIndexes.Clear()
-        For Each CC As CtrlWinClass In DisplayGlobals.ControlCache(FormIndex).Values
+        For Each CC As CtrlWinClass In MelriZaCommonModule.ControlCache(FormIndex).Values
             If CC.CtrlAggiornabile Then _selectedIndexes.Add(CC.OrdineScritturaPerLogStoreEChart)
         Next
         _selectedIndexes.Sort()
         For i As Integer = 0 To _selectedIndexes.Count - 1
             Dim order As Integer = _selectedIndexes(i)
-            For Each cnt As CtrlWinClass In DisplayGlobals.ControlCache(FormIndex).Values
+            For Each cnt As CtrlWinClass In MelriZaCommonModule.ControlCache(FormIndex).Values
                 If cnt.CtrlAggiornabile Then
                     If cnt.OrdineScritturaPerLogStoreEChart = order Then
                         If cnt.tipo = 6 Then
-                            DisplayGlobals.ItemControllers(FormIndex).SelectControl(cnt)
+                            MelriZaCommonModule.ItemControllers(FormIndex).SelectControl(cnt)
                             Exit Sub
                         End If
                     End If
@@ -383,7 +383,7 @@ Partial Friend Class DisplayController
             If My.Computer.Keyboard.CtrlKeyDown = True Then
                 b.Selected = True
             Else
-                For Each controlItem As CtrlWinClass In DisplayGlobals.ControlCache(FormIndex).Values
+                For Each controlItem As CtrlWinClass In MelriZaCommonModule.ControlCache(FormIndex).Values
                     Dim isSelected As Boolean = (controlItem.ID = b.ID)
                     If (Not controlItem.Selected = isSelected) Then
                         controlItem.Selected = isSelected
@@ -410,16 +410,16 @@ Partial Friend Class DisplayController
         ' An updatable type 6 control takes focus directly. Otherwise the current focus is kept as
         ' long as it still names an updatable type 6 control.
         If cont.tipo = 6 And cont.CtrlAggiornabile Then
-            DisplayGlobals.FormStates(FormIndex).Oggetto_focusato = cont.ID
+            MelriZaCommonModule.FormStates(FormIndex).Oggetto_focusato = cont.ID
             Exit Sub
         End If
 
         Dim flagg As Boolean = False
 
-        For Each CC In DisplayGlobals.ControlCache(FormIndex).Values
+        For Each CC In MelriZaCommonModule.ControlCache(FormIndex).Values
             If (CC.tipo = 6 And CC.CtrlAggiornabile) Then
 
-                If DisplayGlobals.FormStates(FormIndex).Oggetto_focusato = CC.ID Then
+                If MelriZaCommonModule.FormStates(FormIndex).Oggetto_focusato = CC.ID Then
                     flagg = True
                     Exit For
                 End If
@@ -434,7 +434,7 @@ Partial Friend Class DisplayController
         CC = cont
         flag_trovato_il_corrispndente = False
 
-        For Each cnt_corr As CtrlWinClass In DisplayGlobals.ControlCache(FormIndex).Values
+        For Each cnt_corr As CtrlWinClass In MelriZaCommonModule.ControlCache(FormIndex).Values
 
             ' This picks the first match in cache enumeration order with a higher ID, not
             ' necessarily the next ID. Lower IDs are tried only if none is found.
@@ -447,7 +447,7 @@ Partial Friend Class DisplayController
         Next
 
         If flag_trovato_il_corrispndente = False Then
-            For Each cnt_corr As CtrlWinClass In DisplayGlobals.ControlCache(FormIndex).Values
+            For Each cnt_corr As CtrlWinClass In MelriZaCommonModule.ControlCache(FormIndex).Values
 
                 If (cnt_corr.ID < cont.ID) And (cnt_corr.tipo = 6) And cnt_corr.CtrlAggiornabile Then
                     flag_trovato_il_corrispndente = True
@@ -469,7 +469,7 @@ Partial Friend Class DisplayController
                 ' Visibility is checked on the control for cont, not on the one that receives
                 ' focus.
                 If mycontrol2.Visible Then
-                    DisplayGlobals.FormStates(FormIndex).Oggetto_focusato = CC.ID
+                    MelriZaCommonModule.FormStates(FormIndex).Oggetto_focusato = CC.ID
                 End If
             End If
         End If
@@ -502,16 +502,16 @@ Partial Friend Class DisplayController
         Dim changed As Boolean = False
         Dim sizeChanged As Boolean = False
         Dim index As Integer = -1
-        If DisplayGlobals.ControlCache.ContainsKey(FormIndex) Then
-            For Each cnt As CtrlWinClass In DisplayGlobals.ControlCache(FormIndex).Values
+        If MelriZaCommonModule.ControlCache.ContainsKey(FormIndex) Then
+            For Each cnt As CtrlWinClass In MelriZaCommonModule.ControlCache(FormIndex).Values
                 If cnt.CtrlAggiornabile And cnt.Selected Then
                     index += 1
                     If PendingItems.Count > index Then
                         ' The size depends on IsGridVisible, so toggling the grid counts as a
                         ' change. A size mismatch alone also sets sizeChanged.
-                        If PendingItems(index).Text <> cnt.MyKeyInCollection Or Not PendingItems(index).Index = cnt.VarAddressAndSize.VarSource.CustomSize(DisplayGlobals.IsGridVisible) Then
+                        If PendingItems(index).Text <> cnt.MyKeyInCollection Or Not PendingItems(index).Index = cnt.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) Then
                             changed = True
-                            If Not PendingItems(index).Index = cnt.VarAddressAndSize.VarSource.CustomSize(DisplayGlobals.IsGridVisible) Then sizeChanged = True
+                            If Not PendingItems(index).Index = cnt.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) Then sizeChanged = True
                             Exit For
                         End If
                     Else
@@ -532,21 +532,21 @@ Partial Friend Class DisplayController
             count = 0
             Dim showBounds As Boolean = True
             ' In calibration with list type 104 or 105 no frames are drawn around the selection.
-            If DisplayGlobals.FormStates(FormIndex).Sottomodalita_comunicazione = DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
-                Select Case DisplayGlobals.FormStates(FormIndex).CalibrationListType
+            If MelriZaCommonModule.FormStates(FormIndex).Sottomodalita_comunicazione = DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+                Select Case MelriZaCommonModule.FormStates(FormIndex).CalibrationListType
                     Case 104, 105
                         showBounds = False
                 End Select
             End If
             ' keepControls skips both the clear and all frame and button placement.
             If Not keepControls Then ClearControls()
-            If DisplayGlobals.ControlCache.ContainsKey(FormIndex) Then
-                For Each cnt As CtrlWinClass In DisplayGlobals.ControlCache(FormIndex).Values
+            If MelriZaCommonModule.ControlCache.ContainsKey(FormIndex) Then
+                For Each cnt As CtrlWinClass In MelriZaCommonModule.ControlCache(FormIndex).Values
                     If cnt.CtrlAggiornabile Then
                         If cnt.Selected Then
                             Dim entry As SelectionEntry
                             entry.Text = cnt.MyKeyInCollection
-                            entry.Index = cnt.VarAddressAndSize.VarSource.CustomSize(DisplayGlobals.IsGridVisible)
+                            entry.Index = cnt.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)
                             PendingItems.Add(entry)
                             count += 1
                             ' Only the first selected control becomes the active control, stored
@@ -608,10 +608,10 @@ Partial Friend Class DisplayController
                     _closeButton.Top = buttonTop
                     ' When frozen or not editable, the move handle keeps its current state.
                     ' Display mode shows it and calibration hides it.
-                    If Not DisplayGlobals.FormStates(FormIndex).Frozen And DisplayGlobals.FormStates(FormIndex).Modifica_Abilitata Then
-                        If DisplayGlobals.FormStates(FormIndex).Sottomodalita_comunicazione = DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY Then
+                    If Not MelriZaCommonModule.FormStates(FormIndex).Frozen And MelriZaCommonModule.FormStates(FormIndex).Modifica_Abilitata Then
+                        If MelriZaCommonModule.FormStates(FormIndex).Sottomodalita_comunicazione = DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY Then
                             ShowMoveHandle(True)
-                        ElseIf DisplayGlobals.FormStates(FormIndex).Sottomodalita_comunicazione = DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+                        ElseIf MelriZaCommonModule.FormStates(FormIndex).Sottomodalita_comunicazione = DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
                             ShowMoveHandle(False)
                         End If
                     End If
@@ -628,7 +628,7 @@ Partial Friend Class DisplayController
             ' Properties are never redefined in calibration. Mode 1 does nothing, mode 2 redefines
             ' whenever ShowForm is True, and mode 3 also needs IsFormPending and a changed
             ' selection.
-            If DisplayGlobals.FormStates(FormIndex).Sottomodalita_comunicazione <> DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+            If MelriZaCommonModule.FormStates(FormIndex).Sottomodalita_comunicazione <> DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
                 Select Case mode
                     Case 1
                     Case 2
@@ -638,7 +638,7 @@ Partial Friend Class DisplayController
                     Case 3
                         ' With AndAlso, ShowForm is not called at all when either earlier test
                         ' fails.
-                        If DisplayGlobals.IsFormPending AndAlso changed AndAlso qIvtJsrW8v5l3pMirm7C.FormController.ShowForm(FormIndex) Then
+                        If MelriZaCommonModule.IsFormPending AndAlso changed AndAlso qIvtJsrW8v5l3pMirm7C.FormController.ShowForm(FormIndex) Then
                             gLW5RSrSGkRMrniuSOLR.AppContext.PropertyController.ridefinisci_properties_da_controdamodificare(FormIndex, keepControls)
                         End If
                 End Select

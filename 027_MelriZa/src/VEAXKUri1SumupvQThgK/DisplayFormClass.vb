@@ -54,7 +54,7 @@ Namespace VEAXKUri1SumupvQThgK
                 Case 1024
                     ' Only the text is produced here. Dato_ING_Scaled is not updated for this
                     ' type.
-                    DatoSTR = CalneZa.StringModule.STRING_FROM_HEX(DatoPerIng.DatoHex_Interpretato, DatoPerIng.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.GlobalData.IsGridVisible))
+                    DatoSTR = CalneZa.StringModule.STRING_FROM_HEX(DatoPerIng.DatoHex_Interpretato, DatoPerIng.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible))
 
                 Case Else
                     'o è un numero, o float o un numero con conversione e scaling
@@ -82,7 +82,7 @@ Namespace VEAXKUri1SumupvQThgK
                         'eventuale conversione per valori negativi
                         If (CalneZa.EvneZa.IsSigned(DatoPerIng.CustomConversionANDType) = True) Then
                             'valore negativo: sottraggo offset
-                            offsetNumero = App.KnobControl.KnobController.PowerOf(256, CShort(DatoPerIng.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.GlobalData.IsGridVisible)))
+                            offsetNumero = App.KnobControl.KnobController.PowerOf(256, CShort(DatoPerIng.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)))
                             ' Signed types wrap like two's complement: values at or above half the
                             ' offset become negative. With an offset of 65536, a raw 65535 becomes
                             ' -1, 32768 becomes -32768 and 32767 stays positive.
@@ -154,7 +154,7 @@ Namespace VEAXKUri1SumupvQThgK
 
 
                 Case 1024
-                    datoSTR = CalneZa.StringModule.STRING_FROM_HEX(DatoPerCtrl.DatoHex_Interpretato, DatoPerCtrl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.GlobalData.IsGridVisible))
+                    datoSTR = CalneZa.StringModule.STRING_FROM_HEX(DatoPerCtrl.DatoHex_Interpretato, DatoPerCtrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible))
 
                 Case Else
                     'o è un numero, o float e un numero con conversione e scaling
@@ -177,7 +177,7 @@ Namespace VEAXKUri1SumupvQThgK
                         'eventuale conversione per valori negativi
                         If (CalneZa.EvneZa.IsSigned(DatoPerCtrl.CustomConversionANDType) = True) Then
                             'valore negativo: sottraggo offset
-                            offsetNumero = App.KnobControl.KnobController.PowerOf(256, CShort(DatoPerCtrl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.GlobalData.IsGridVisible)))
+                            offsetNumero = App.KnobControl.KnobController.PowerOf(256, CShort(DatoPerCtrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)))
                             If numericValue >= offsetNumero / 2 Then
                                 numericValue = numericValue - offsetNumero
                             End If
@@ -230,7 +230,7 @@ Namespace VEAXKUri1SumupvQThgK
             Dim someForm As System.Windows.Forms.Form = AppContext.AppContext.Form
             Dim IRDMIface As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface = AppContext.AppContext.RemoteDeviceManagementAccessUnit
             Dim devicetype As DorroLio.EvmeLor.AlterDeviceEnum = AppContext.AppContext.CurrentDeviceType
-            Dim file_da_aprire As String = W7kHE9rWcbWLx9JQ3mTM.GlobalData.FormStates(IdxWin).Base.DeviceCompleFileName_full
+            Dim file_da_aprire As String = MelriZaCommonModule.FormStates(IdxWin).Base.DeviceCompleFileName_full
 
             Dim useInProjectSharedDbMirror As Integer = 0
             Dim ForceFileCopy As Boolean = False
@@ -253,9 +253,9 @@ Namespace VEAXKUri1SumupvQThgK
                     ' are read on line, so the read has the names to look up.
                     CalneZa.EvneZa.RicavaVariabiliFormule(dtsdev, Dictionary_Variabili_da_Formula, Trim(namefilext_formula))
 
-                    Dim file_da_leggere As String = W7kHE9rWcbWLx9JQ3mTM.GlobalData.FormStates(IdxWin).Base.DeviceCompleFileName_full
+                    Dim file_da_leggere As String = MelriZaCommonModule.FormStates(IdxWin).Base.DeviceCompleFileName_full
 
-                    Dim myECTLimitClass As New TalvaLor.ECTLimitsClass(AppContext.AppContext.CollectionPNMC(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManagementAccessUnit, AppContext.AppContext.GridFilterService, AppContext.AppContext.RunningLocation, W7kHE9rWcbWLx9JQ3mTM.GlobalData.OperatorName)
+                    Dim myECTLimitClass As New TalvaLor.ECTLimitsClass(AppContext.AppContext.CollectionPNMC(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManagementAccessUnit, AppContext.AppContext.GridFilterService, AppContext.AppContext.RunningLocation, MelriZaCommonModule.OperatorName)
                     If myECTLimitClass.Leggi_valori_formula_on_line(CType(AppContext.AppContext.FormParent, System.Windows.Forms.Form).Text, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), myform, AppContext.AppContext.RemoteDeviceManagementAccessUnit, AppContext.AppContext.CurrentDeviceType, file_da_leggere, 1, Dictionary_Variabili_da_Formula) = True Then
                         Error_on_formula = True
                     End If
@@ -286,7 +286,7 @@ Namespace VEAXKUri1SumupvQThgK
 
             ' _selectedIndexes ends up holding the sorted order numbers of updatable controls
             ' only, and _sequenceCounter equals its count.
-            For Each ctrl_winclass_a As TalvaLor.CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.GlobalData.ControlCache(IdxWin).Values
+            For Each ctrl_winclass_a As TalvaLor.CtrlWinClass In MelriZaCommonModule.ControlCache(IdxWin).Values
                 If ctrl_winclass_a.CtrlAggiornabile = True Then
                     _selectedIndexes.Add(ctrl_winclass_a.OrdineScritturaPerLogStoreEChart)
                     _sequenceCounter += 1
@@ -322,7 +322,7 @@ Namespace VEAXKUri1SumupvQThgK
 
                 Dim ordine_di_lettura As Integer = _selectedIndexes(ordine_effettivo)
 
-                For Each ctrl_winclass_a As TalvaLor.CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.GlobalData.ControlCache(IdxWin).Values
+                For Each ctrl_winclass_a As TalvaLor.CtrlWinClass In MelriZaCommonModule.ControlCache(IdxWin).Values
                     If (ctrl_winclass_a.CtrlAggiornabile = True) Then
 
                         If ctrl_winclass_a.OrdineScritturaPerLogStoreEChart = ordine_di_lettura Then
@@ -420,7 +420,7 @@ Namespace VEAXKUri1SumupvQThgK
 
                 _sequenceCounter = 0
 
-                For Each ctrl_winclass_a As TalvaLor.CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.GlobalData.ControlCache(IdxWin).Values
+                For Each ctrl_winclass_a As TalvaLor.CtrlWinClass In MelriZaCommonModule.ControlCache(IdxWin).Values
                     If ctrl_winclass_a.CtrlAggiornabile = True Then
                         _selectedIndexes.Add(ctrl_winclass_a.OrdineScritturaPerLogStoreEChart)
                         _sequenceCounter += 1
@@ -475,7 +475,7 @@ Namespace VEAXKUri1SumupvQThgK
 
                     ordine_di_lettura = _selectedIndexes(ordine_effettivo)
 
-                    For Each ctrl_winclass_a As TalvaLor.CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.GlobalData.ControlCache(IdxWin).Values
+                    For Each ctrl_winclass_a As TalvaLor.CtrlWinClass In MelriZaCommonModule.ControlCache(IdxWin).Values
                         If ctrl_winclass_a.CtrlAggiornabile = True Then
                             If ctrl_winclass_a.OrdineScritturaPerLogStoreEChart = ordine_di_lettura Then
                                 SetupControlAndFormSource(enbable_graf, ctrl_winclass_a, -1, False, True, True)
@@ -497,7 +497,7 @@ Namespace VEAXKUri1SumupvQThgK
                 '--------
             ElseIf ResolveKind() = App.DeviceStatus.CalibrationTools.LoadStatus.VerticalView Then
                 ' la visualizzazione è in verticale
-                For Each ctrl_winclass_a As TalvaLor.CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.GlobalData.ControlCache(IdxWin).Values
+                For Each ctrl_winclass_a As TalvaLor.CtrlWinClass In MelriZaCommonModule.ControlCache(IdxWin).Values
                     If ctrl_winclass_a.CtrlAggiornabile = True Then
                         ' Hidden controls are made visible only when requested, and only when
                         ' TryGetControl sets dt_keyex. Every updatable control is set up either
@@ -574,24 +574,24 @@ Namespace VEAXKUri1SumupvQThgK
 
             '*********************
             'imposto che la maschera non contiene elementi grafici
-            W7kHE9rWcbWLx9JQ3mTM.GlobalData.FormStates(IdxWin).QuantitaOggettiFinestra = 0
+            MelriZaCommonModule.FormStates(IdxWin).QuantitaOggettiFinestra = 0
             '**********************
             UndoCollection.Clear()
             RedoCollection.Clear()
 
-            W7kHE9rWcbWLx9JQ3mTM.GlobalData.FormStates(IdxWin).OperationCounter = 0
-            W7kHE9rWcbWLx9JQ3mTM.GlobalData.FormStates(IdxWin).OperationIndex = 0
+            MelriZaCommonModule.FormStates(IdxWin).OperationCounter = 0
+            MelriZaCommonModule.FormStates(IdxWin).OperationIndex = 0
 
-            If W7kHE9rWcbWLx9JQ3mTM.GlobalData.ControlCache.ContainsKey(IdxWin) Then
-                For Each ctrl_winclass_a As TalvaLor.CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.GlobalData.ControlCache(IdxWin).Values
+            If MelriZaCommonModule.ControlCache.ContainsKey(IdxWin) Then
+                For Each ctrl_winclass_a As TalvaLor.CtrlWinClass In MelriZaCommonModule.ControlCache(IdxWin).Values
 
                     ' In calibration sub-mode the window's own step is sent from inside the loop,
                     ' so it is sent once per cached control. In other modes each control is
                     ' handled individually.
-                    If W7kHE9rWcbWLx9JQ3mTM.GlobalData.FormStates(IdxWin).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+                    If MelriZaCommonModule.FormStates(IdxWin).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
 
-                        If CStr(W7kHE9rWcbWLx9JQ3mTM.GlobalData.FormStates(IdxWin).CalibrazionePassaggio.ECTObjectGUID).Trim() <> "" Then
-                            CalibrationMessaging.CalibrationNotifier.SendCalibrationDataToMainMenu(W7kHE9rWcbWLx9JQ3mTM.GlobalData.FormStates(IdxWin).CalibrazionePassaggio, 1100, Nothing)
+                        If CStr(MelriZaCommonModule.FormStates(IdxWin).CalibrazionePassaggio.ECTObjectGUID).Trim() <> "" Then
+                            CalibrationMessaging.CalibrationNotifier.SendCalibrationDataToMainMenu(MelriZaCommonModule.FormStates(IdxWin).CalibrazionePassaggio, 1100, Nothing)
                         End If
 
                     Else
@@ -604,8 +604,8 @@ Namespace VEAXKUri1SumupvQThgK
 
                 ' The entry is emptied and its key removed. Code that indexes ControlCache(IdxWin)
                 ' afterwards needs a new entry first.
-                W7kHE9rWcbWLx9JQ3mTM.GlobalData.ControlCache(IdxWin).Clear()
-                W7kHE9rWcbWLx9JQ3mTM.GlobalData.ControlCache.Remove(IdxWin)
+                MelriZaCommonModule.ControlCache(IdxWin).Clear()
+                MelriZaCommonModule.ControlCache.Remove(IdxWin)
 
             Else
 
@@ -619,7 +619,7 @@ Namespace VEAXKUri1SumupvQThgK
 
             ControlsByKey.Clear()
 
-            W7kHE9rWcbWLx9JQ3mTM.GlobalData.FormStates(IdxWin).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
+            MelriZaCommonModule.FormStates(IdxWin).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
         End Sub
 
         ''' <summary>
@@ -631,11 +631,11 @@ Namespace VEAXKUri1SumupvQThgK
 
             Dim passaggi As List(Of CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione) = New List(Of CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione)
 
-            If CStr(W7kHE9rWcbWLx9JQ3mTM.GlobalData.FormStates(IdxWin).CalibrazionePassaggio.ECTObjectGUID).Trim() <> "" Then
-                passaggi.Add(W7kHE9rWcbWLx9JQ3mTM.GlobalData.FormStates(IdxWin).CalibrazionePassaggio)
+            If CStr(MelriZaCommonModule.FormStates(IdxWin).CalibrazionePassaggio.ECTObjectGUID).Trim() <> "" Then
+                passaggi.Add(MelriZaCommonModule.FormStates(IdxWin).CalibrazionePassaggio)
             End If
 
-            For Each ctrl_winclass_a As TalvaLor.CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.GlobalData.ControlCache(IdxWin).Values
+            For Each ctrl_winclass_a As TalvaLor.CtrlWinClass In MelriZaCommonModule.ControlCache(IdxWin).Values
 
                 If ctrl_winclass_a.CtrlAggiornabile Then
                     Select Case ctrl_winclass_a.tipo

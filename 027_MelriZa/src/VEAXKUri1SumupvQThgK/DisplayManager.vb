@@ -94,7 +94,7 @@ Partial Friend Class DisplayManager
                             KnobController.IsCommunicating = False
                             KnobController.HandleKnobLinkState()
                             MainWindowModule.SetPotCommandOff()
-                            MessageBoxHelper.ShowMessage(AppContext.AppContext.MessageCaption, AppContext.AppContext.MessageText, AppContext.AppContext.MessageHint, GlobalData.OperatorName, MsgBoxStyle.Exclamation, 97, Nothing)
+                            MessageBoxHelper.ShowMessage(AppContext.AppContext.MessageCaption, AppContext.AppContext.MessageText, AppContext.AppContext.MessageHint, MelriZaCommonModule.OperatorName, MsgBoxStyle.Exclamation, 97, Nothing)
                         End If
                     End If
 
@@ -258,7 +258,7 @@ Partial Friend Class DisplayManager
         '-------------------------------------------------
         'SUB INNESCATA SU DOPPIO CLICK
         '-------------------------------------------------
-        With GlobalData.FormStates(FormIndex)
+        With MelriZaCommonModule.FormStates(FormIndex)
             If Not .FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE Then Return
         End With
 
@@ -278,14 +278,14 @@ Partial Friend Class DisplayManager
         '***********************************************************
         '*******************************************************
         '-------------------------------------
-        If Not GlobalData.FormStates(FormIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE Then Return
+        If Not MelriZaCommonModule.FormStates(FormIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE Then Return
 
         If HasEnabledWriters() Then Return
 
         ' Not binds before And here. With editing disabled and PrintQuality 0 this returns; with
         ' editing disabled otherwise, edit mode is switched on first.
-        If Not GlobalData.FormStates(FormIndex).Modifica_Abilitata And GlobalData.PrintQuality = 0 Then Return
-        If Not GlobalData.FormStates(FormIndex).Modifica_Abilitata Then ToggleEditMode()
+        If Not MelriZaCommonModule.FormStates(FormIndex).Modifica_Abilitata And MelriZaCommonModule.PrintQuality = 0 Then Return
+        If Not MelriZaCommonModule.FormStates(FormIndex).Modifica_Abilitata Then ToggleEditMode()
 
         SelectControl(b)
         RefreshSelection(2, False)
@@ -336,7 +336,7 @@ Partial Friend Class DisplayManager
     ''' </summary>
     Public Sub ToggleCommand(ByVal b As CtrlWinClass)
         '-------------------------
-        With GlobalData.FormStates(FormIndex)
+        With MelriZaCommonModule.FormStates(FormIndex)
             If Not .FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE Then Return
         End With
         If CalibrationTools.IsLocked Then Return
@@ -345,7 +345,7 @@ Partial Friend Class DisplayManager
 
         If Not EditPermissions.CanSendCommands Then Return
 
-        If Not GlobalData.IsGridVisible Then Return
+        If Not MelriZaCommonModule.IsGridVisible Then Return
 
         If Not b.RisultatoUltimaLettura Then Return
 
@@ -462,7 +462,7 @@ Partial Friend Class DisplayManager
         'SUB INNESCATA SU MOUSE DOWN 
         'e VIENE PASSATO IL BOTTONE SINISTRO O DESTRO DEL MOUSE
         '-------------------------------------------------
-        With GlobalData.FormStates(FormIndex)
+        With MelriZaCommonModule.FormStates(FormIndex)
             If Not .FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE Then Return
         End With
         Dim key = CType(b, Controllo_tipo_misura).CtrlWinKey
@@ -551,9 +551,9 @@ Partial Friend Class DisplayManager
     Public Function CanEditValue(ByVal b As CtrlWinClass) As Boolean
         '------------------------------
         '------------------------------------------
-        If Not GlobalData.FormStates(FormIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE Then Return False
+        If Not MelriZaCommonModule.FormStates(FormIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE Then Return False
 
-        If GlobalData.FormStates(FormIndex).Frozen Then Return False
+        If MelriZaCommonModule.FormStates(FormIndex).Frozen Then Return False
 
         If Not EditPermissions.CanEditValues Then Return False
 
@@ -563,7 +563,7 @@ Partial Friend Class DisplayManager
 
         If Not EditPermissions.CanSendCommands Then Return False
 
-        If Not GlobalData.IsGridVisible Then Return False
+        If Not MelriZaCommonModule.IsGridVisible Then Return False
 
         If Not b.RisultatoUltimaLettura Then Return False
 
@@ -588,8 +588,8 @@ Partial Friend Class DisplayManager
         'SE ESISTE SI APRE IL PANNELLO VALORI DI MISURA
         '-------------------------------------
 
-        If Not GlobalData.FormStates(FormIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE Then Return
-        If GlobalData.FormStates(FormIndex).Frozen Then Return
+        If Not MelriZaCommonModule.FormStates(FormIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE Then Return
+        If MelriZaCommonModule.FormStates(FormIndex).Frozen Then Return
         If Not EditPermissions.CanEditValues Then Return
 
         If CalibrationTools.IsLocked Then Return

@@ -40,8 +40,8 @@ Namespace VEAXKUri1SumupvQThgK
             Dim writeItem As BookWritingClass = Me.PendingWrites.Item(0)
             Dim writeControl As CtrlWinClass = writeItem.GetControl
             Dim ComandoIRQ As String = writeItem.GetContentToWrite
-            If SharedState.FormStates(CInt(writeControl.windowindex)).Sottomodalita_comunicazione = DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
-                If SharedState.FormStates(CInt(writeControl.windowindex)).Base.ReadOnlyFlag Then
+            If MelriZaCommonModule.FormStates(CInt(writeControl.windowindex)).Sottomodalita_comunicazione = DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+                If MelriZaCommonModule.FormStates(CInt(writeControl.windowindex)).Base.ReadOnlyFlag Then
                     ' This returns True before the busy flag or the updater are touched, so
                     ' nothing needs restoring on this path.
                     Return True
@@ -60,7 +60,7 @@ Namespace VEAXKUri1SumupvQThgK
             ApplicationRuntime.PollingModule.WaitForPendingWorker()
             Dim ro1 As UInt64
             ' ro1 is set only in calibration mode. Otherwise GetChannelAddress receives zero.
-            If SharedState.FormStates(CInt(writeControl.windowindex)).Sottomodalita_comunicazione = DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+            If MelriZaCommonModule.FormStates(CInt(writeControl.windowindex)).Sottomodalita_comunicazione = DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
                 ro1 = ApplicationRuntime.PollingModule.GetCalibrationAddress(AppContext.AppContext.MainForm, writeControl).ReadOnlyAddressValue
             End If
             Dim ScaledValue As Double
@@ -75,24 +75,24 @@ Namespace VEAXKUri1SumupvQThgK
                 Dim Indirizzo As New AddressS
                 Indirizzo = ApplicationRuntime.PollingModule.GetChannelAddress(writeControl, ro1).Clone
                 If Indirizzo.IsOK Then
-                    AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_Hex_versioni(writeControl.DbMisBasePuro_get, Indirizzo.ReadOnlyAddressValue, AddressoutputNO0x, writeControl.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), 4, 20)
+                    AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_Hex_versioni(writeControl.DbMisBasePuro_get, Indirizzo.ReadOnlyAddressValue, AddressoutputNO0x, writeControl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), 4, 20)
                     Threading.Thread.Sleep(10)
                 End If
                 If writeControl.DbMisBasePuro_get <> "_PPCI_244_" Then
                     AppContext.AppContext.Devices(0).ECTCommObj.SCO_DisWren()
                 End If
 
-                For Each cachedControl As CtrlWinClass In SharedState.ControlCache(CInt(Me.FormIndex)).Values
+                For Each cachedControl As CtrlWinClass In MelriZaCommonModule.ControlCache(CInt(Me.FormIndex)).Values
                     If cachedControl.MyKeyInCollection = writeControl.MyKeyInCollection Then
 
                         ' The changed area is stored in CalibrazionePassaggio before it is sent
                         ' with code 1300, so the calibration view gets the address and size of
                         ' this write.
-                        SharedState.FormStates(CInt(Me.FormIndex)).CalibrazionePassaggio.ChangedMemoryAreaStartAddress = CUInt(Indirizzo.ReadOnlyAddressValue)
-                        SharedState.FormStates(CInt(Me.FormIndex)).CalibrazionePassaggio.ChangedMemoryAreaSize = writeControl.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible)
+                        MelriZaCommonModule.FormStates(CInt(Me.FormIndex)).CalibrazionePassaggio.ChangedMemoryAreaStartAddress = CUInt(Indirizzo.ReadOnlyAddressValue)
+                        MelriZaCommonModule.FormStates(CInt(Me.FormIndex)).CalibrazionePassaggio.ChangedMemoryAreaSize = writeControl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)
 
-                        Dim Aggiornamenti As CalneZa.EvneZa.ModifiedByteInfo() = AppContext.AppContext.Devices(0).ECTCommObj.GetChangedBufferInfo(writeControl.DbMisBasePuro_get, writeControl.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), CInt(writeControl.VarAddressAndSize.VarSource.CalibrationOffset), VariabileOutput, AddressoutputNO0x)
-                        CalibrationMessaging.CalibrationNotifier.SendCalibrationDataToMainMenu(SharedState.FormStates(CInt(Me.FormIndex)).CalibrazionePassaggio, 1300, Aggiornamenti)
+                        Dim Aggiornamenti As CalneZa.EvneZa.ModifiedByteInfo() = AppContext.AppContext.Devices(0).ECTCommObj.GetChangedBufferInfo(writeControl.DbMisBasePuro_get, writeControl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), CInt(writeControl.VarAddressAndSize.VarSource.CalibrationOffset), VariabileOutput, AddressoutputNO0x)
+                        CalibrationMessaging.CalibrationNotifier.SendCalibrationDataToMainMenu(MelriZaCommonModule.FormStates(CInt(Me.FormIndex)).CalibrazionePassaggio, 1300, Aggiornamenti)
                         cachedControl.SettaLetturaContinua()
                         cachedControl.RisultatoUltimaLettura = False
                         ' The text is rewritten only when conversion changed what was entered, so
@@ -134,7 +134,7 @@ Namespace VEAXKUri1SumupvQThgK
             Dim Bufferino1() As Byte
             ' Only 4-byte (Single) and 8-byte (Double) variables are supported. Any other size
             ' sets unsupported and returns "0".
-            Select Case (item.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible))
+            Select Case (item.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible))
                 Case 4
                     Dim FloatBufferino As Single = CSng(value)
                     FloatBufferino = item.CustomScaling.IngToIng_Scaled_to_Orig_X_Single(FloatBufferino, False)
@@ -151,12 +151,12 @@ Namespace VEAXKUri1SumupvQThgK
             ' ReDim sets the upper bound, so the buffer holds size + 1 bytes. Index 0 stays unused
             ' and the value bytes go in from index 1 for the one-based hex helper. For a 4-byte
             ' float that is Bufferino1(0..4) with data in 1..4.
-            ReDim Bufferino1(item.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible))
-            Array.Copy(Bufferino, 0, Bufferino1, 1, item.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible))
+            ReDim Bufferino1(item.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible))
+            Array.Copy(Bufferino, 0, Bufferino1, 1, item.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible))
             Dim NewVarContent As String = ""
             ' With an empty DbMisBasePuro the result is "", not "0".
             If item.DbMisBasePuro_get <> "" Then
-                NewVarContent = FromOneBasedByteArrayToHexString(item.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), True, Bufferino1)
+                NewVarContent = FromOneBasedByteArrayToHexString(item.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), True, Bufferino1)
             End If
 
             Return NewVarContent
@@ -180,8 +180,8 @@ Namespace VEAXKUri1SumupvQThgK
             ' read-only form still waits here.
             ApplicationRuntime.PollingModule.WaitForPendingWorker()
             Dim ro1 As UInt64
-            If SharedState.FormStates(item.windowindex).Sottomodalita_comunicazione = DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
-                If SharedState.FormStates(item.windowindex).Base.ReadOnlyFlag Then
+            If MelriZaCommonModule.FormStates(item.windowindex).Sottomodalita_comunicazione = DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+                If MelriZaCommonModule.FormStates(item.windowindex).Base.ReadOnlyFlag Then
                     GoTo RestoreUpdater
                 Else
                     ro1 = ApplicationRuntime.PollingModule.GetCalibrationAddress(AppContext.AppContext.MainForm, item).ReadOnlyAddressValue
@@ -229,7 +229,7 @@ Namespace VEAXKUri1SumupvQThgK
                 End Select
 
 
-                AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(item.DbMisBasePuro_get, Indirizzo.ReadOnlyAddressValue, numero, item.VarAddressAndSize.VarSource.CustomSize(SharedState.IsGridVisible), FlagBigEndian)
+                AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(item.DbMisBasePuro_get, Indirizzo.ReadOnlyAddressValue, numero, item.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), FlagBigEndian)
                 Threading.Thread.Sleep(10)
             End If
             If item.DbMisBasePuro_get <> "_PPCI_244_" Then
@@ -239,7 +239,7 @@ Namespace VEAXKUri1SumupvQThgK
 
             ' Unlike ProcessNextWrite, no calibration notification is sent here. The matching
             ' control is only set back to continuous reading.
-            For Each cachedControl As CtrlWinClass In SharedState.ControlCache(CInt(Me.FormIndex)).Values
+            For Each cachedControl As CtrlWinClass In MelriZaCommonModule.ControlCache(CInt(Me.FormIndex)).Values
                 If cachedControl.MyKeyInCollection = item.MyKeyInCollection Then
                     cachedControl.SettaLetturaContinua()
                     cachedControl.RisultatoUltimaLettura = False
@@ -272,7 +272,7 @@ RestoreUpdater:
 
         Private Sub ResetAlignmentValues()
             'Reset dei valori
-            For Each cachedControl As CtrlWinClass In SharedState.ControlCache(CInt(Me.FormIndex)).Values
+            For Each cachedControl As CtrlWinClass In MelriZaCommonModule.ControlCache(CInt(Me.FormIndex)).Values
                 cachedControl.tmp_alignment_x1 = 0
                 cachedControl.tmp_alignment_y1 = 0
                 cachedControl.tmp_alignment_x2 = 0
@@ -283,7 +283,7 @@ RestoreUpdater:
         End Sub
         Private Sub ResetSelectedControls()
             Dim found As Boolean
-            For Each cachedControl As CtrlWinClass In SharedState.ControlCache(CInt(Me.FormIndex)).Values
+            For Each cachedControl As CtrlWinClass In MelriZaCommonModule.ControlCache(CInt(Me.FormIndex)).Values
                 If cachedControl.Selected Then
                     Dim targetControl As New System.Windows.Forms.Control
                     Me.TryGetControl(cachedControl.MyKeyInCollection, found, targetControl)
@@ -315,7 +315,7 @@ RestoreUpdater:
             ' regrouped, so they are cleared first. Only selected controls receive bounds.
             ResetAlignmentValues()
 
-            For Each cachedControl As CtrlWinClass In SharedState.ControlCache(CInt(Me.FormIndex)).Values
+            For Each cachedControl As CtrlWinClass In MelriZaCommonModule.ControlCache(CInt(Me.FormIndex)).Values
                 If cachedControl.Selected Then
                     With Me.GetControlBounds(cachedControl)
                         cachedControl.tmp_alignment_x1 = .Left
@@ -328,8 +328,8 @@ RestoreUpdater:
             Next
 
             Dim allControls(-1) As CtrlWinClass
-            ReDim Preserve allControls(SharedState.ControlCache(CInt(Me.FormIndex)).Values.Count - 1)
-            SharedState.ControlCache(CInt(Me.FormIndex)).Values.CopyTo(allControls, 0)
+            ReDim Preserve allControls(MelriZaCommonModule.ControlCache(CInt(Me.FormIndex)).Values.Count - 1)
+            MelriZaCommonModule.ControlCache(CInt(Me.FormIndex)).Values.CopyTo(allControls, 0)
             Dim controlList As New List(Of CtrlWinClass)
             controlList = allControls.ToList
 
@@ -505,21 +505,21 @@ RestoreUpdater:
         End Function
 
         Public Sub ToggleEditMode()
-            If SharedState.FormStates(CInt(Me.FormIndex)).Sottomodalita_comunicazione = DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then
+            If MelriZaCommonModule.FormStates(CInt(Me.FormIndex)).Sottomodalita_comunicazione = DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then
                 Exit Sub
             End If
             ' Every condition applies only to switching editing on. Switching it off is always
             ' allowed, except in stripchart mode, which never toggles.
-            If Not SharedState.FormStates(CInt(Me.FormIndex)).Modifica_Abilitata Then
+            If Not MelriZaCommonModule.FormStates(CInt(Me.FormIndex)).Modifica_Abilitata Then
                 AppContext.AppContext.UpdatePermissions()
                 If Not AccessControl.EditPermissions.CanEdit Then Exit Sub
-                If SharedState.FormStates(CInt(Me.FormIndex)).Frozen Then Exit Sub
+                If MelriZaCommonModule.FormStates(CInt(Me.FormIndex)).Frozen Then Exit Sub
                 If Me.HasEnabledWriters() Then Exit Sub
             End If
 
-            SharedState.FormStates(CInt(Me.FormIndex)).Modifica_Abilitata = Not SharedState.FormStates(CInt(Me.FormIndex)).Modifica_Abilitata
+            MelriZaCommonModule.FormStates(CInt(Me.FormIndex)).Modifica_Abilitata = Not MelriZaCommonModule.FormStates(CInt(Me.FormIndex)).Modifica_Abilitata
             ' Drawing the grid dots follows the edit mode.
-            SharedState.FormStates(CInt(Me.FormIndex)).Flag_disegna_puntini = SharedState.FormStates(CInt(Me.FormIndex)).Modifica_Abilitata
+            MelriZaCommonModule.FormStates(CInt(Me.FormIndex)).Flag_disegna_puntini = MelriZaCommonModule.FormStates(CInt(Me.FormIndex)).Modifica_Abilitata
             Me.UpdateBackground()
         End Sub
 

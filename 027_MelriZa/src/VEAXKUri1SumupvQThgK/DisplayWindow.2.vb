@@ -28,7 +28,7 @@ Partial Friend Class DisplayWindow
             Case "WINEDITOR_POPUP_PROPERTIES"
                 ' Properties are only shown in edit mode, so edit mode is switched on first if it
                 ' is off. It is never switched off here.
-                If W7kHE9rWcbWLx9JQ3mTM.DisplayStore.FormStates(WindowIndex).Modifica_Abilitata = False Then ToggleEditMode()
+                If MelriZaCommonModule.FormStates(WindowIndex).Modifica_Abilitata = False Then ToggleEditMode()
 
                 RefreshSelection(2, False)
 
@@ -36,7 +36,7 @@ Partial Friend Class DisplayWindow
                 EditRgbColor()
 
             Case "WINEDITOR_POPUP_SELECTALL"
-                For Each item As CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.DisplayStore.ControlCache(WindowIndex).Values
+                For Each item As CtrlWinClass In MelriZaCommonModule.ControlCache(WindowIndex).Values
                     item.Selected = True
                 Next
                 RefreshSelection(3, False)
@@ -60,7 +60,7 @@ Partial Friend Class DisplayWindow
                     Case Else
                         referenceName = qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
                 End Select
-                For Each item As CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.DisplayStore.ControlCache(WindowIndex).Values
+                For Each item As CtrlWinClass In MelriZaCommonModule.ControlCache(WindowIndex).Values
                     Dim itemName As String = ""
                     Select Case item.tipo
 
@@ -142,7 +142,7 @@ Partial Friend Class DisplayWindow
             Case "WINEDITOR_POPUP_ENABLE"
                 ToggleEditMode()
             Case "WINEDITOR_POPUP_SEND_TO_CHART"
-                ChartPane.RefreshModeDisplay(True, W7kHE9rWcbWLx9JQ3mTM.DisplayStore.FormStates(WindowIndex).Multiple_Track)
+                ChartPane.RefreshModeDisplay(True, MelriZaCommonModule.FormStates(WindowIndex).Multiple_Track)
 
 
             Case "WINEDITOR_POPUP_LOGENABLE"
@@ -182,8 +182,8 @@ Partial Friend Class DisplayWindow
                         RefreshSelection(3, False)
                     End If
                     ' The strip chart is re-entered so its tracks follow the new order.
-                    If W7kHE9rWcbWLx9JQ3mTM.DisplayStore.FormStates(WindowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then ChartPane.EnterDisplayMode(False, W7kHE9rWcbWLx9JQ3mTM.DisplayStore.FormStates(WindowIndex).Multiple_Track)
-                    If W7kHE9rWcbWLx9JQ3mTM.DisplayStore.FormStates(WindowIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(W7kHE9rWcbWLx9JQ3mTM.DisplayStore.ItemControllers(WindowIndex).IsFlagged)
+                    If MelriZaCommonModule.FormStates(WindowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then ChartPane.EnterDisplayMode(False, MelriZaCommonModule.FormStates(WindowIndex).Multiple_Track)
+                    If MelriZaCommonModule.FormStates(WindowIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(MelriZaCommonModule.ItemControllers(WindowIndex).IsFlagged)
                 End If
 
             Case "WINEDITOR_POPUP_SAVE"
@@ -207,7 +207,7 @@ Partial Friend Class DisplayWindow
     ''' whole selection. In calibration mode the remaining items are then restacked in one column.
     ''' </summary>
     Public Sub ArrangeCalibrationItems()
-        For Each item As CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.DisplayStore.ControlCache(WindowIndex).Values
+        For Each item As CtrlWinClass In MelriZaCommonModule.ControlCache(WindowIndex).Values
             Select Case item.tipo
                 Case enumDisplayObjectType.TIPO_CALIBRATION_CURVE, enumDisplayObjectType.TIPO_CALIBRATION_MAP
                     item.Selected = True
@@ -226,12 +226,12 @@ Partial Friend Class DisplayWindow
             App.DeviceStatus.CalibrationTools.UpdateSamplingCheckbox()
             App.DeviceStatus.CalibrationTools.UpdateEngineCheckbox()
             Modified(True)
-            If W7kHE9rWcbWLx9JQ3mTM.DisplayStore.FormStates(WindowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+            If MelriZaCommonModule.FormStates(WindowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
                 Dim posY As Integer = 0
                 Dim column As Integer = 0
                 Dim startY As Integer = posY
                 Dim maxWidth As Integer = 0
-                For Each item As CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.DisplayStore.ControlCache(WindowIndex).Values
+                For Each item As CtrlWinClass In MelriZaCommonModule.ControlCache(WindowIndex).Values
                     ' The column is always 0 here, so every item goes to x = 0.
                     If item.posx <> column * AppContext.AppContext.GridStep Then item.posx = column * AppContext.AppContext.GridStep
                     If item.posy <> posY * AppContext.AppContext.GridStep Then item.posy = posY * AppContext.AppContext.GridStep
@@ -252,7 +252,7 @@ Partial Friend Class DisplayWindow
             End If
         End If
         ' The log state is refreshed after any change to the item set.
-        If W7kHE9rWcbWLx9JQ3mTM.DisplayStore.FormStates(WindowIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(W7kHE9rWcbWLx9JQ3mTM.DisplayStore.ItemControllers(WindowIndex).IsFlagged)
+        If MelriZaCommonModule.FormStates(WindowIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(MelriZaCommonModule.ItemControllers(WindowIndex).IsFlagged)
         RefreshSelection(3, False)
     End Sub
 
@@ -262,7 +262,7 @@ Partial Friend Class DisplayWindow
     ''' </summary>
     Public Sub RedoAndFocus()
         Redo()
-        If W7kHE9rWcbWLx9JQ3mTM.DisplayStore.FormStates(WindowIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(W7kHE9rWcbWLx9JQ3mTM.DisplayStore.ItemControllers(WindowIndex).IsFlagged)
+        If MelriZaCommonModule.FormStates(WindowIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(MelriZaCommonModule.ItemControllers(WindowIndex).IsFlagged)
         ContentPanel.Focus()
     End Sub
 
@@ -271,7 +271,7 @@ Partial Friend Class DisplayWindow
     ''' </summary>
     Public Sub ReloadAndFocus()
         Undo()
-        If W7kHE9rWcbWLx9JQ3mTM.DisplayStore.FormStates(WindowIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(W7kHE9rWcbWLx9JQ3mTM.DisplayStore.ItemControllers(WindowIndex).IsFlagged)
+        If MelriZaCommonModule.FormStates(WindowIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(MelriZaCommonModule.ItemControllers(WindowIndex).IsFlagged)
 
         ContentPanel.Focus()
 
@@ -279,14 +279,14 @@ Partial Friend Class DisplayWindow
     End Sub
 
     Public Function HasItems() As Boolean
-        Return W7kHE9rWcbWLx9JQ3mTM.DisplayStore.ControlCache(WindowIndex).Values.Count > 0
+        Return MelriZaCommonModule.ControlCache(WindowIndex).Values.Count > 0
     End Function
 
     ''' <summary>
     ''' Text items never count. Other items count only with a non-empty DbMisCompleto.
     ''' </summary>
     Public Function HasNamedItems() As Boolean
-        For Each item As CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.DisplayStore.ControlCache(WindowIndex).Values
+        For Each item As CtrlWinClass In MelriZaCommonModule.ControlCache(WindowIndex).Values
             If item.tipo <> enumDisplayObjectType.TIPO_TESTO AndAlso item.DbMisCompleto_get <> "" Then Return True
         Next
         Return False
@@ -296,7 +296,7 @@ Partial Friend Class DisplayWindow
     ''' Only selected items are checked. It returns False when nothing is selected.
     ''' </summary>
     Public Function IsAnySelectedOfType(ByVal tipo As Integer) As Boolean
-        For Each item As CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.DisplayStore.ControlCache(WindowIndex).Values
+        For Each item As CtrlWinClass In MelriZaCommonModule.ControlCache(WindowIndex).Values
             If item.Selected Then
                 If item.tipo = tipo Then Return True
             End If

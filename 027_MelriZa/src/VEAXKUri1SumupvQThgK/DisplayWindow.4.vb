@@ -167,7 +167,7 @@ Partial Friend Class DisplayWindow
             ' The Exit For below leaves only the items loop. The bar and container loops keep
             ' going, so if several Document bars hold this WindowIndex, the last one found is the
             ' one closed.
-            For Each container As UserControlTabContainer In W7kHE9rWcbWLx9JQ3mTM.GlobalState.TabContainers
+            For Each container As UserControlTabContainer In MelriZaCommonModule.TabContainers
                 For Each dockBar As DevComponents.DotNetBar.Bar In container.GetBarManager().Bars
                     If dockBar.DockSide = DevComponents.DotNetBar.eDockSide.Document Then
                         For Each item As DevComponents.DotNetBar.BaseItem In dockBar.Items
@@ -267,8 +267,8 @@ Partial Friend Class DisplayWindow
     Private Sub OnScreenResize(ByVal sender As Object, ByVal e As EventArgs)
         ' A tab page has no ResizeBegin/ResizeEnd, so each resize runs the begin and end handlers
         ' back to back. Form mode wires those to the same two methods.
-        W7kHE9rWcbWLx9JQ3mTM.GlobalState.ItemControllers(WindowIndex).OnActivated(sender, e)
-        W7kHE9rWcbWLx9JQ3mTM.GlobalState.ItemControllers(WindowIndex).OnDeactivated(sender, e)
+        MelriZaCommonModule.ItemControllers(WindowIndex).OnActivated(sender, e)
+        MelriZaCommonModule.ItemControllers(WindowIndex).OnDeactivated(sender, e)
     End Sub
 
     Public Function ResolveKind() As App.DeviceStatus.CalibrationTools.LoadStatus
@@ -276,7 +276,7 @@ Partial Friend Class DisplayWindow
         ' Or and And do not short-circuit, so both sides always run and FormStates(WindowIndex)
         ' must exist even when the first test fails. In VB a Nothing PageKey also compares equal
         ' to "". The result is Loaded only when RealChild is set.
-        If (W7kHE9rWcbWLx9JQ3mTM.GlobalState.LastErrorCode = 1 Or PageKey = "") And W7kHE9rWcbWLx9JQ3mTM.GlobalState.FormStates(WindowIndex).RealChild Then kind = App.DeviceStatus.CalibrationTools.LoadStatus.Loaded
+        If (MelriZaCommonModule.LastErrorCode = 1 Or PageKey = "") And MelriZaCommonModule.FormStates(WindowIndex).RealChild Then kind = App.DeviceStatus.CalibrationTools.LoadStatus.Loaded
         Return kind
     End Function
 
@@ -347,9 +347,9 @@ Partial Friend Class DisplayWindow
         Dim currentColor As Color
         ' With no readable colour on the selection, no dialog is shown.
         If Not TryReadSelectedColor(currentColor) Then Return
-        Dim picker As New ECTColorPicker.Cp(AppContext.AppContext.MenuDataSet, W7kHE9rWcbWLx9JQ3mTM.GlobalState.OperatorName, 200) With {
+        Dim picker As New ECTColorPicker.Cp(AppContext.AppContext.MenuDataSet, MelriZaCommonModule.OperatorName, 200) With {
             .StartPosition = FormStartPosition.CenterScreen,
-            .HeaderText = CalneZa.EvneZa.GetMenuItem(AppContext.AppContext.MenuDataSet, "frmColorPicker", W7kHE9rWcbWLx9JQ3mTM.GlobalState.OperatorName, "WINNAME", "", Nothing, False),
+            .HeaderText = CalneZa.EvneZa.GetMenuItem(AppContext.AppContext.MenuDataSet, "frmColorPicker", MelriZaCommonModule.OperatorName, "WINNAME", "", Nothing, False),
             .DialogLabel = "",
             .RGB = currentColor}
         ' The handler is removed as soon as ShowDialog returns, so only previews made during this
@@ -376,11 +376,11 @@ Partial Friend Class DisplayWindow
     End Sub
 
     Public Sub CountUpdatableControls(ByVal index As Short)
-        W7kHE9rWcbWLx9JQ3mTM.GlobalState.FormStates(index).QuantitaOggettiFinestra = 0
-        For Each ctrl As TalvaLor.CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.GlobalState.ControlCache(index).Values
+        MelriZaCommonModule.FormStates(index).QuantitaOggettiFinestra = 0
+        For Each ctrl As TalvaLor.CtrlWinClass In MelriZaCommonModule.ControlCache(index).Values
             ' The count restarts at zero on each call. CShort throws OverflowException above 32767
             ' updatable controls.
-            If ctrl.CtrlAggiornabile Then W7kHE9rWcbWLx9JQ3mTM.GlobalState.FormStates(index).QuantitaOggettiFinestra = CShort(W7kHE9rWcbWLx9JQ3mTM.GlobalState.FormStates(index).QuantitaOggettiFinestra + 1)
+            If ctrl.CtrlAggiornabile Then MelriZaCommonModule.FormStates(index).QuantitaOggettiFinestra = CShort(MelriZaCommonModule.FormStates(index).QuantitaOggettiFinestra + 1)
         Next
         App.DeviceStatus.CalibrationTools.ResetCalibrationStateIfInactive()
     End Sub
@@ -393,7 +393,7 @@ Partial Friend Class DisplayWindow
 
     Private Sub ReportErrorReason(ByVal ctrl As TalvaLor.CtrlWinClass)
         Dim text As String = ctrl.CustomDescription
-        Dim reason As TalvaLor.DisplayErrorReason = ctrl.NoCommunicationDictionaryID(W7kHE9rWcbWLx9JQ3mTM.GlobalState.IsGridVisible, ApplicationRuntime.PollingModule.IsCalibrationRunning, AppContext.AppContext.CommunicationStatus(0), W7kHE9rWcbWLx9JQ3mTM.GlobalState.FormStates(WindowIndex).Base.Parola_Ok)
+        Dim reason As TalvaLor.DisplayErrorReason = ctrl.NoCommunicationDictionaryID(MelriZaCommonModule.IsGridVisible, ApplicationRuntime.PollingModule.IsCalibrationRunning, AppContext.AppContext.CommunicationStatus(0), MelriZaCommonModule.FormStates(WindowIndex).Base.Parola_Ok)
         ' A reason of 0 adds no text. A reason above 0 indexes ErrorReasonTexts and is appended
         ' after a blank line, for example "Pump" + blank line + reason text.
         If reason > 0 Then text = text & Environment.NewLine & Environment.NewLine & AppContext.AppContext.ErrorReasonTexts(reason)
@@ -409,11 +409,11 @@ Partial Friend Class DisplayWindow
         End Get
         Set(ByVal value As Boolean)
             _hasPendingRedraw = value
-            W7kHE9rWcbWLx9JQ3mTM.GlobalState.FormStates(WindowIndex).StatoDatiModificati = value
+            MelriZaCommonModule.FormStates(WindowIndex).StatoDatiModificati = value
             ' StatoDatiModificati is updated even while frozen. The "* " title marker changes only
             ' when not frozen and only on a transition, so a change made while frozen shows up in
             ' the title only after the next transition.
-            If Not W7kHE9rWcbWLx9JQ3mTM.GlobalState.FormStates(WindowIndex).Frozen Then
+            If Not MelriZaCommonModule.FormStates(WindowIndex).Frozen Then
                 If value Then
                     If _dirtyMarker = "" Then
                         _dirtyMarker = "* "

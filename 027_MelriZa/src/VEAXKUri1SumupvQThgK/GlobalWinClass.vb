@@ -22,7 +22,7 @@ Partial Friend Class GlobalWinClass
 
         ' When several controls match, the last one wins. If none match, the ByRef outputs are
         ' left as the caller passed them.
-        For Each ctrl In W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.ControlCache(Me.WindowIndex).Values
+        For Each ctrl In MelriZaCommonModule.ControlCache(Me.WindowIndex).Values
             If ctrl.CtrlAggiornabile Then
                 If Trim(ctrl.DbMisCompleto_get()) <> "" Then
                     If System.IO.Path.GetFileNameWithoutExtension(ctrl.DbMisCompleto_get()) <> "" Then
@@ -191,7 +191,7 @@ Partial Friend Class GlobalWinClass
 
         ' Live typing is applied only when PrintCopies is 1. A control with custom slider
         ' management decides this through SliderChangeInstantlyApplied instead.
-        Dim applyNow As Boolean = W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.PrintCopies = 1
+        Dim applyNow As Boolean = MelriZaCommonModule.PrintCopies = 1
         If ctrl.CustomSliderManagement Then
             applyNow = ctrl.SliderChangeInstantlyApplied
         End If
@@ -237,7 +237,7 @@ Partial Friend Class GlobalWinClass
 
         '=========================================================================================
         Dim scaler As GallaNor.ScaleConverter = ctrl.CustomScaling
-        Dim mysize As Integer = ctrl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible)
+        Dim mysize As Integer = ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)
         'statistiche
         Dim mydevindex As Integer = 0 ' statistiche della prima periferica selezionata
         Dim issigned As Boolean = EvneZa.IsSigned(ctrl.CustomConversionANDType)
@@ -253,7 +253,7 @@ Partial Friend Class GlobalWinClass
             ' One binary step in engineering units: range / (2^(bytes*8) - 1). For example, 1 byte
             ' over 0..255 gives 255/255 = 1, and 2 bytes over 0..65535 gives 1. Float type 3 gets
             ' 0, so no tolerance applies to it.
-            risol1 = (maxIng - minIng) / (Math.Pow(2, ctrl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible) * 8) - 1)
+            risol1 = (maxIng - minIng) / (Math.Pow(2, ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) * 8) - 1)
         End If
 
         If EvneZa.IsSigned(ctrl.CustomConversionANDType) Then
@@ -281,8 +281,8 @@ Partial Friend Class GlobalWinClass
 
             ' Converts to binary and back so that the stored value is the one the device will
             ' actually hold, not the typed one.
-            binValue = ctrl.CustomScaling.Ingtobin_X(value, ctrl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible), True)
-            scaledValue = ctrl.CustomScaling.Bintoing_X(binValue, ctrl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible), True)
+            binValue = ctrl.CustomScaling.Ingtobin_X(value, ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), True)
+            scaledValue = ctrl.CustomScaling.Bintoing_X(binValue, ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), True)
 
             ' If rounding through binary flipped the sign, 0x0 is written instead. The real bits
             ' are kept only when the difference is under one step.
@@ -430,7 +430,7 @@ Partial Friend Class GlobalWinClass
             For index = 1 To Len(trimmed)
                 hexDigits = hexDigits & Hex(Asc(Mid(trimmed, index, 1)))
             Next
-            hexLength = ctrl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible) * 2
+            hexLength = ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) * 2
             If Len(hexDigits) < hexLength Then hexDigits = hexDigits.PadRight(hexLength, "0"c)
 
             If ctrl.DbMisBasePuro_get <> "" Then
@@ -472,7 +472,7 @@ Partial Friend Class GlobalWinClass
 
                 value = Val(trimmed)
 
-                Dim myres As ULong = ctrl.CustomScaling.Ingtobin_X(value, ctrl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible), False)
+                Dim myres As ULong = ctrl.CustomScaling.Ingtobin_X(value, ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), False)
                 Dim myoutstr As String = CalneZa.StringModule.HEX_From_Dec(myres)
                 ' An empty hex string from the scaled conversion counts as a failed conversion.
                 If myoutstr = "" Then
@@ -492,7 +492,7 @@ Partial Friend Class GlobalWinClass
         End If
         ' The hex form may have at most two digits per byte plus the "0x" prefix. A 2-byte
         ' variable allows up to 6 characters, as in "0x1234".
-        If Len(formatted) > (ctrl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible) * 2 + 2) Then
+        If Len(formatted) > (ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) * 2 + 2) Then
             If showMessages Then
                 Dim args(0) As String
                 args(0) = input
@@ -534,7 +534,7 @@ Partial Friend Class GlobalWinClass
                         ' Decodes the hex back through the scaling, using the database signedness,
                         ' so the limits are checked on what the device would read.
                         Dim myuj2 As ULong = StringModule.ValEsa(formatted)
-                        Dim mytmpdouble As Double = ctrl.CustomScaling.Bintoing_X(myuj2, ctrl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible), IsSigned(ctrl.DtbConversionANDType))
+                        Dim mytmpdouble As Double = ctrl.CustomScaling.Bintoing_X(myuj2, ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), IsSigned(ctrl.DtbConversionANDType))
 
                         If mytmpdouble < ctrl.DtbLimMinimum_ING_scaled Or mytmpdouble > ctrl.DtbLimMaximum_ING_scaled Then
                             ' Within one step outside a limit the value is accepted as decoded,

@@ -22,7 +22,7 @@ Partial Friend Class ScadaChart
         ' The loop below adds to ControlCache of the current window, so the selection is read from
         ' clones taken first. Enumerating the live dictionaries while adding to one of them would
         ' throw InvalidOperationException.
-        For Each dict As Dictionary(Of Integer, CtrlWinClass) In AppState.ControlCache.Values
+        For Each dict As Dictionary(Of Integer, CtrlWinClass) In MelriZaCommonModule.ControlCache.Values
             For Each ctrlxx As CtrlWinClass In dict.Values
                 colIncollare.Add(DirectCast(ctrlxx.Clone, CtrlWinClass))
             Next
@@ -59,7 +59,7 @@ Partial Friend Class ScadaChart
                     ctrlincollato.CtrlAggiornabile = True
                     ' Dictionary.Add throws if NextControlId returns an ID already present in this
                     ' window.
-                    AppState.ControlCache(Me.CurrentWindowIndex).Add(ctrlincollato.ID, ctrlincollato)
+                    MelriZaCommonModule.ControlCache(Me.CurrentWindowIndex).Add(ctrlincollato.ID, ctrlincollato)
                     Me.BuildControl(ctrlincollato)
                     Dim CreatoDeviceDriver As Boolean = False
                     If (ctrlincollato.CtrlAggiornabile) Then
@@ -72,7 +72,7 @@ Partial Friend Class ScadaChart
                                         ' The pointer value comes from the controller of the
                                         ' source window, read with the source control. It is not
                                         ' taken from the new copy.
-                                        ApplyPointerDefault(ctrlincollato, AppState.ItemControllers(CtrlCopiato.windowindex).GetClampedPointerValue(CtrlCopiato))
+                                        ApplyPointerDefault(ctrlincollato, MelriZaCommonModule.ItemControllers(CtrlCopiato.windowindex).GetClampedPointerValue(CtrlCopiato))
                                     End If
                                 End If
                             Case 5
@@ -133,7 +133,7 @@ Partial Friend Class ScadaChart
         ' only in RtuList(0).
         If CtrlCursor.DbMisBasePuro_get() <> "" And Not (CtrlCursor.tipo = 1) And DevProtocollo <> "" And DevProtocollo <> "ETHERNET" And DevBitRate <> 0 Then
 
-            For Each CtrlCopiato As CtrlWinClass In AppState.ControlCache(Me.CurrentWindowIndex).Values
+            For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.CurrentWindowIndex).Values
 
                 If CtrlCopiato.CtrlAggiornabile Then
                     If CtrlCopiato.DbMisBasePuro_get() <> "" Then
@@ -159,7 +159,7 @@ Partial Friend Class ScadaChart
     Private Function AllSelectedCompatible() As Boolean
         AllSelectedCompatible = True
 
-        For Each dict As Dictionary(Of Integer, CtrlWinClass) In AppState.ControlCache.Values
+        For Each dict As Dictionary(Of Integer, CtrlWinClass) In MelriZaCommonModule.ControlCache.Values
             For Each CtrlCopiato As CtrlWinClass In dict.Values
 
                 If CtrlCopiato.Selected Then
@@ -180,7 +180,7 @@ Partial Friend Class ScadaChart
         End If
         Dim visibile As Boolean
 
-        For Each CtrlCopiato As CtrlWinClass In AppState.ControlCache(Me.CurrentWindowIndex).Values
+        For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.CurrentWindowIndex).Values
             If CtrlCopiato.CtrlAggiornabile Then
                 If CtrlCopiato.Selected Then
                     ' Undo is pushed for every selected updatable control. Redo is pushed below
@@ -219,7 +219,7 @@ Partial Friend Class ScadaChart
             Exit Sub
         End If
         Dim visibile As Boolean
-        For Each CtrlCopiato As CtrlWinClass In AppState.ControlCache(Me.CurrentWindowIndex).Values
+        For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.CurrentWindowIndex).Values
             If CtrlCopiato.CtrlAggiornabile Then
                 If CtrlCopiato.Selected Then
                     Me.PushUndoState(CtrlCopiato)
@@ -273,7 +273,7 @@ Partial Friend Class ScadaChart
                     ' Every selected tipo 5 control takes the cursor's size, whether that size is
                     ' larger or smaller.
                     maxLedOrGaugeOrCustomControlSize = CtrlCursor.LedOrGaugeOrCustomControlSize
-                    For Each CtrlCopiato As CtrlWinClass In AppState.ControlCache(Me.CurrentWindowIndex).Values
+                    For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.CurrentWindowIndex).Values
                         If CtrlCopiato.Selected Then
                             Select Case CtrlCopiato.tipo
                                 Case 5
@@ -294,7 +294,7 @@ Partial Friend Class ScadaChart
                     Next
                 Case 4
                     maxLedOrGaugeOrCustomControlSize = CtrlCursor.LedOrGaugeOrCustomControlSize
-                    For Each CtrlCopiato As CtrlWinClass In AppState.ControlCache(Me.CurrentWindowIndex).Values
+                    For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.CurrentWindowIndex).Values
                         If CtrlCopiato.Selected Then
                             Select Case CtrlCopiato.tipo
                                 Case 4
@@ -319,7 +319,7 @@ Partial Friend Class ScadaChart
                     maxlargh1_valenza = CtrlCursor.LarghezzaTesto1
                     maxlargh2_valenza = CtrlCursor.LarghezzaTesto2
                     maxlargh3_valenza = CtrlCursor.LarghezzaTestoV
-                    For Each CtrlCopiato As CtrlWinClass In AppState.ControlCache(Me.CurrentWindowIndex).Values
+                    For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.CurrentWindowIndex).Values
                         If CtrlCopiato.Selected Then
                             Select Case CtrlCopiato.tipo
                                 ' Tipo 13 counts toward the maxima, but the loop below never
@@ -337,7 +337,7 @@ Partial Friend Class ScadaChart
                             End Select
                         End If
                     Next
-                    For Each CtrlCopiato As CtrlWinClass In AppState.ControlCache(Me.CurrentWindowIndex).Values
+                    For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.CurrentWindowIndex).Values
                         If CtrlCopiato.Selected Then
                             Select Case CtrlCopiato.tipo
                                 Case 2, 11
@@ -368,7 +368,7 @@ Partial Friend Class ScadaChart
             End Select
         End If
         ' This runs whether or not anything was resized.
-        AppState.FormStates(Me.CurrentWindowIndex).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
+        MelriZaCommonModule.FormStates(Me.CurrentWindowIndex).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
         CalibrationTools.UpdateCommunicationEnabled(CurrentWindowIndex)
         KnobController.HandleKnobLinkState()
         UpdateStatusItems()
@@ -396,7 +396,7 @@ Partial Friend Class ScadaChart
         Dim XMax As Integer = Integer.MinValue
         Dim YMax As Integer = Integer.MinValue
         Dim swcx, swcy As Integer
-        For Each CtrlCopiato As CtrlWinClass In AppState.ControlCache(Me.CurrentWindowIndex).Values
+        For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.CurrentWindowIndex).Values
             If CtrlCopiato.Selected Then
                 Dim SwcCopy As New System.Windows.Forms.Control
                 Me.TryGetControl(CtrlCopiato.MyKeyInCollection, visibile, SwcCopy)
@@ -422,7 +422,7 @@ Partial Friend Class ScadaChart
     ''' This is a linear scan of the current window only. The key is compared with the exact string.
     ''' </summary>
     Public Function HasControlWithKey(ByVal MyKeyInCollection As String) As Boolean
-        For Each ctrlxx As CtrlWinClass In AppState.ControlCache(Me.CurrentWindowIndex).Values
+        For Each ctrlxx As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.CurrentWindowIndex).Values
             If ctrlxx.MyKeyInCollection = MyKeyInCollection Then
                 Return True
             End If
@@ -434,8 +434,8 @@ Partial Friend Class ScadaChart
         ' Unlike the other members, this one tolerates a window with no entry in ControlCache. The
         ' other members index it directly, which throws KeyNotFoundException if the entry is
         ' missing.
-        If AppState.ControlCache.ContainsKey(Me.CurrentWindowIndex) Then
-            For Each ctrl_selezionato As CtrlWinClass In AppState.ControlCache(Me.CurrentWindowIndex).Values
+        If MelriZaCommonModule.ControlCache.ContainsKey(Me.CurrentWindowIndex) Then
+            For Each ctrl_selezionato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.CurrentWindowIndex).Values
                 ' Only the current window is cleared. Selections in other windows stay, and
                 ' PasteSelectedControls reads them.
                 ctrl_selezionato.Selected = False

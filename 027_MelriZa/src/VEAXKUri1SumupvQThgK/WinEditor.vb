@@ -48,7 +48,7 @@ Namespace VEAXKUri1SumupvQThgK
             _lastKeyTick = t
             If t < t1 Then Exit Sub
 
-            If W7kHE9rWcbWLx9JQ3mTM.SharedData.FormStates(WindowIndex).Modifica_Abilitata Then
+            If MelriZaCommonModule.FormStates(WindowIndex).Modifica_Abilitata Then
                 ' Ctrl+Z/Y/C run only while editing is enabled. The key still continues into the
                 ' Select below, where it reaches Case Else.
                 If e.KeyCode = Keys.Z AndAlso e.Control Then ReloadAndFocus()
@@ -72,7 +72,7 @@ Namespace VEAXKUri1SumupvQThgK
                     End If
 
                 Case Keys.Delete
-                    If W7kHE9rWcbWLx9JQ3mTM.SharedData.FormStates(WindowIndex).Modifica_Abilitata Then
+                    If MelriZaCommonModule.FormStates(WindowIndex).Modifica_Abilitata Then
                         If Not HasEnabledWriters() Then
                             ' Delete requires editing enabled, no open writers, and calibration
                             ' neither locked nor running.
@@ -85,7 +85,7 @@ Namespace VEAXKUri1SumupvQThgK
                 Case Keys.Enter
                     ' Enter acts only when exactly one control is selected.
                     If CountSelected() = 1 Then
-                        For Each ctrl In W7kHE9rWcbWLx9JQ3mTM.SharedData.ControlCache(WindowIndex).Values
+                        For Each ctrl In MelriZaCommonModule.ControlCache(WindowIndex).Values
                             If ctrl.Selected Then
                                 ToggleCommand(ctrl)
                                 Exit For
@@ -98,7 +98,7 @@ Namespace VEAXKUri1SumupvQThgK
                         ' Digit keys 1–9 work from both the main row and the numpad. Every enabled
                         ' control whose shortcut index matches is toggled, because the loop does
                         ' not stop at the first match. Indexes outside 1–9 never fire.
-                        For Each ctrl In W7kHE9rWcbWLx9JQ3mTM.SharedData.ControlCache(WindowIndex).Values
+                        For Each ctrl In MelriZaCommonModule.ControlCache(WindowIndex).Values
                             If ctrl.CommandEnabled Then
                                 If ctrl.CommandShortCutIndex > 0 Then
                                     Dim ShortCutNum As Integer = CInt(ctrl.CommandShortCutIndex)
@@ -169,7 +169,7 @@ Namespace VEAXKUri1SumupvQThgK
         Private Sub ChildForm_KeyTab()
             C.CommonModuleAC.SuperDebugPrint("ChildForm_KeyTab")
             ' Tab does nothing until the form has fully loaded, and Ctrl+Tab is ignored.
-            If Not W7kHE9rWcbWLx9JQ3mTM.SharedData.FormStates(WindowIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE Then Exit Sub
+            If Not MelriZaCommonModule.FormStates(WindowIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE Then Exit Sub
             If My.Computer.Keyboard.CtrlKeyDown Then Exit Sub
             ' Renumbering comes first so the write orders read below are current.
             App.DeviceStatus.CalibrationTools.RenumberControlsOrder(WindowIndex)
@@ -179,7 +179,7 @@ Namespace VEAXKUri1SumupvQThgK
             Dim OrdineScritturaDiControlloSelezionato As Integer
             ' CtrlSelezionato ends as the last selected control found. Stepping only runs when
             ' exactly one is selected.
-            For Each Ctrl In W7kHE9rWcbWLx9JQ3mTM.SharedData.ControlCache(WindowIndex).Values
+            For Each Ctrl In MelriZaCommonModule.ControlCache(WindowIndex).Values
                 If Ctrl.Selected Then
                     CtrlSelezionato = Ctrl
                     xCount = xCount + 1
@@ -200,9 +200,9 @@ Namespace VEAXKUri1SumupvQThgK
                     ' order, so the SortedDictionary yields them in ascending write order. Add
                     ' throws on a repeated write order, and nothing here catches it, so write
                     ' orders must be unique among these controls.
-                    For Each StrumentiLogAbilitatiALog As Integer In W7kHE9rWcbWLx9JQ3mTM.SharedData.ControlCache(WindowIndex).Keys
+                    For Each StrumentiLogAbilitatiALog As Integer In MelriZaCommonModule.ControlCache(WindowIndex).Keys
                         Dim CtrlWinClass_TEMP As New B.CtrlWinClass
-                        W7kHE9rWcbWLx9JQ3mTM.SharedData.ControlCache(WindowIndex).TryGetValue(StrumentiLogAbilitatiALog, CtrlWinClass_TEMP)
+                        MelriZaCommonModule.ControlCache(WindowIndex).TryGetValue(StrumentiLogAbilitatiALog, CtrlWinClass_TEMP)
                         If CtrlWinClass_TEMP.CtrlAggiornabile Then
                             If CtrlWinClass_TEMP.tipo = 6 Then
                                 Call ListaCtrlAbilitatiALogStore.Add(CtrlWinClass_TEMP.OrdineScritturaPerLogStoreEChart, StrumentiLogAbilitatiALog)
@@ -224,7 +224,7 @@ Namespace VEAXKUri1SumupvQThgK
                                 Try
                                     Dim chiave As Integer
                                     ListaCtrlAbilitatiALogStore.TryGetValue(index, chiave)
-                                    W7kHE9rWcbWLx9JQ3mTM.SharedData.ControlCache(WindowIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
+                                    MelriZaCommonModule.ControlCache(WindowIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
                                 Catch ex As Exception
                                     C.CommonModuleAC.SuperDebugPrint(ex.Message)
                                     CtrlSelezionatoDaAbilitare = Nothing
@@ -241,7 +241,7 @@ Namespace VEAXKUri1SumupvQThgK
                                     Try
                                         Dim chiave As Integer
                                         ListaCtrlAbilitatiALogStore.TryGetValue(index, chiave)
-                                        W7kHE9rWcbWLx9JQ3mTM.SharedData.ControlCache(WindowIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
+                                        MelriZaCommonModule.ControlCache(WindowIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
                                     Catch ex As Exception
                                         C.CommonModuleAC.SuperDebugPrint(ex.Message)
                                         CtrlSelezionatoDaAbilitare = Nothing
@@ -262,7 +262,7 @@ Namespace VEAXKUri1SumupvQThgK
                                 Try
                                     Dim chiave As Integer
                                     ListaCtrlAbilitatiALogStore.TryGetValue(index, chiave)
-                                    W7kHE9rWcbWLx9JQ3mTM.SharedData.ControlCache(WindowIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
+                                    MelriZaCommonModule.ControlCache(WindowIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
                                 Catch ex As Exception
                                     C.CommonModuleAC.SuperDebugPrint(ex.Message)
                                     CtrlSelezionatoDaAbilitare = Nothing
@@ -280,7 +280,7 @@ Namespace VEAXKUri1SumupvQThgK
                                     Try
                                         Dim chiave As Integer
                                         ListaCtrlAbilitatiALogStore.TryGetValue(index, chiave)
-                                        W7kHE9rWcbWLx9JQ3mTM.SharedData.ControlCache(WindowIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
+                                        MelriZaCommonModule.ControlCache(WindowIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
                                     Catch ex As Exception
                                         C.CommonModuleAC.SuperDebugPrint(ex.Message)
                                         CtrlSelezionatoDaAbilitare = Nothing
@@ -323,7 +323,7 @@ Namespace VEAXKUri1SumupvQThgK
             If App.DeviceStatus.CalibrationTools.IsLocked = True Then
                 ' Nothing happens if this form is already in calibration communication submode.
                 ' Otherwise, while calibration is locked, this window is activated.
-                If W7kHE9rWcbWLx9JQ3mTM.SharedData.FormStates(WindowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then Exit Sub
+                If MelriZaCommonModule.FormStates(WindowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then Exit Sub
                 App.DeviceStatus.CalibrationTools.ActivateWindowByIndex(WindowIndex)
             End If
         End Sub
@@ -352,7 +352,7 @@ Namespace VEAXKUri1SumupvQThgK
         End Sub
 
         Public Sub LogChildFormBounds()
-            If Not W7kHE9rWcbWLx9JQ3mTM.SharedData.FormStates(WindowIndex).RealChild Then
+            If Not MelriZaCommonModule.FormStates(WindowIndex).RealChild Then
                 AppContext.AppContext.DisplayWindowsCoord()
             Else
                 ' Logs corners and size. Left 10, Top 20, Width 300, Height 200 gives x1 10, y1
@@ -391,11 +391,11 @@ Namespace VEAXKUri1SumupvQThgK
 
             ' If the child position and the panel size are unchanged, this exits early, and the
             ' export workspace is not rebuilt.
-            If _cachedLeft = W7kHE9rWcbWLx9JQ3mTM.SharedData.ItemControllers(WindowIndex).GetChildLeft() And _cachedTop = W7kHE9rWcbWLx9JQ3mTM.SharedData.ItemControllers(WindowIndex).GetChildTop() And _cachedWidth = ContentPanel.Width And _cachedHeight = ContentPanel.Height Then
+            If _cachedLeft = MelriZaCommonModule.ItemControllers(WindowIndex).GetChildLeft() And _cachedTop = MelriZaCommonModule.ItemControllers(WindowIndex).GetChildTop() And _cachedWidth = ContentPanel.Width And _cachedHeight = ContentPanel.Height Then
                 Exit Sub
             End If
-            _cachedLeft = W7kHE9rWcbWLx9JQ3mTM.SharedData.ItemControllers(WindowIndex).GetChildLeft()
-            _cachedTop = W7kHE9rWcbWLx9JQ3mTM.SharedData.ItemControllers(WindowIndex).GetChildTop()
+            _cachedLeft = MelriZaCommonModule.ItemControllers(WindowIndex).GetChildLeft()
+            _cachedTop = MelriZaCommonModule.ItemControllers(WindowIndex).GetChildTop()
 
             ' Position-only changes skip the layout refresh. A size change refreshes only a
             ' visible host: the native child, the metro child, or the fallback screen when there

@@ -21,7 +21,7 @@ Partial Friend Class WinEditorController
         numetichettelette = 0
         ElapsedTime = My.Computer.Clock.TickCount
 
-        For Each ctrl As CtrlWinClass In WindowRegistry.ControlCache(MFC_WINDOW_OBJECT_KEY).Values
+        For Each ctrl As CtrlWinClass In MelriZaCommonModule.ControlCache(MFC_WINDOW_OBJECT_KEY).Values
             If ctrl.CtrlAggiornabile Then
                 If ctrl.tipo <> 1 Then
                     ' Tipo 1 controls, and controls without a base variable name, are never read.
@@ -31,7 +31,7 @@ Partial Friend Class WinEditorController
                         'Runtime Native
                         If AppContext.AppContext.Devs(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).StaticTableStartAddress.IsOK() Then
                             'If want or device criticity is not Residente and variable is elettable
-                            If (Not lowpriority And Not AppContext.AppContext.Devs(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented) Or (Not ctrl.VarAddressAndSize.AddressIsOk(WindowRegistry.IsGridVisible) And Not ctrl.VarAddressAndSize.VarSource.Illeggibile()) Then
+                            If (Not lowpriority And Not AppContext.AppContext.Devs(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented) Or (Not ctrl.VarAddressAndSize.AddressIsOk(MelriZaCommonModule.IsGridVisible) And Not ctrl.VarAddressAndSize.VarSource.Illeggibile()) Then
                                 ' Continuous reading is set, and the last result cleared, for
                                 ' every control passing the priority test. This happens even when
                                 ' the subset check below then skips it.
@@ -72,9 +72,9 @@ Partial Friend Class WinEditorController
     End Function
 
     Public Function AllControlsValid(ByVal subset As String) As Boolean
-        If WindowRegistry.ControlCache.ContainsKey(MFC_WINDOW_OBJECT_KEY) Then
-            If WindowRegistry.ControlCache(MFC_WINDOW_OBJECT_KEY) IsNot Nothing Then
-                For Each ctrl As CtrlWinClass In WindowRegistry.ControlCache(MFC_WINDOW_OBJECT_KEY).Values
+        If MelriZaCommonModule.ControlCache.ContainsKey(MFC_WINDOW_OBJECT_KEY) Then
+            If MelriZaCommonModule.ControlCache(MFC_WINDOW_OBJECT_KEY) IsNot Nothing Then
+                For Each ctrl As CtrlWinClass In MelriZaCommonModule.ControlCache(MFC_WINDOW_OBJECT_KEY).Values
                     ' Unlike ReadControls, the subset comparison here is case-sensitive and uses
                     ' the control's variable name.
                     If subset = "" Or subset = ctrl.DbMisBasePuro_get() Then
@@ -82,7 +82,7 @@ Partial Friend Class WinEditorController
                             ' Reports False at the first non-tipo-1 control that is readable but
                             ' still has no valid address. A missing or empty cache counts as
                             ' valid.
-                            If Not ctrl.VarAddressAndSize.AddressIsOk(WindowRegistry.IsGridVisible) And Not ctrl.VarAddressAndSize.VarSource.Illeggibile() Then
+                            If Not ctrl.VarAddressAndSize.AddressIsOk(MelriZaCommonModule.IsGridVisible) And Not ctrl.VarAddressAndSize.VarSource.Illeggibile() Then
                                 Return False
                             End If
                         End If
@@ -167,7 +167,7 @@ Partial Friend Class WinEditorController
         LineConfigs(i).IsVisible = True
 
         ' CShort throws an overflow error above 32767 entries.
-        WindowRegistry.FormStates(MFC_WINDOW_OBJECT_KEY).CommIDListCount = CShort(i)
+        MelriZaCommonModule.FormStates(MFC_WINDOW_OBJECT_KEY).CommIDListCount = CShort(i)
 
         Return i
     End Function
@@ -280,7 +280,7 @@ Partial Friend Class WinEditorController
         Dim ConnectionRateLbl As New ToolStripDropDownButton
 
         ConnectionRateLbl.Name = "SMOOTHINGLEVEL"
-        ConnectionRateLbl.Text = Trim(AppContext.AppContext.Translate("StatusBar_frmWinEditor", "SMOOTHINGLEVEL", Nothing)) & ": " & WindowRegistry.FormStates(MFC_WINDOW_OBJECT_KEY).SmoothingLevel.ToString
+        ConnectionRateLbl.Text = Trim(AppContext.AppContext.Translate("StatusBar_frmWinEditor", "SMOOTHINGLEVEL", Nothing)) & ": " & MelriZaCommonModule.FormStates(MFC_WINDOW_OBJECT_KEY).SmoothingLevel.ToString
 
         For i = 0 To 10
             ' Item text must stay a plain integer, because the click handler converts the text
@@ -305,24 +305,24 @@ Partial Friend Class WinEditorController
         CalibrationTools.SetSmoothingLevel(MFC_WINDOW_OBJECT_KEY, CType(sLevel, Integer))
         ' The label shows the level stored in FormStates after SetSmoothingLevel, not the clicked
         ' text.
-        CType(ContentPanel.Controls("info"), StatusStrip).Items.Item("SMOOTHINGLEVEL").Text = Trim(AppContext.AppContext.Translate("StatusBar_frmWinEditor", "SMOOTHINGLEVEL", Nothing)) & ": " & WindowRegistry.FormStates(MFC_WINDOW_OBJECT_KEY).SmoothingLevel.ToString
+        CType(ContentPanel.Controls("info"), StatusStrip).Items.Item("SMOOTHINGLEVEL").Text = Trim(AppContext.AppContext.Translate("StatusBar_frmWinEditor", "SMOOTHINGLEVEL", Nothing)) & ": " & MelriZaCommonModule.FormStates(MFC_WINDOW_OBJECT_KEY).SmoothingLevel.ToString
     End Sub
 
 
     Public Sub SetdFgicoBIcon(ByRef iconaclock As Drawing.Image, ByRef pgif As Drawing.Image, ByRef ppag As Drawing.Image)
         Dim issubscadaeditmod As Boolean = False
         Dim klistamodificata As Boolean = False
-        If WindowRegistry.FormStates(MFC_WINDOW_OBJECT_KEY).LogEnable Then
-            If (Not WindowRegistry.ItemControllers(MFC_WINDOW_OBJECT_KEY).IsFlagged) Then
-                Select Case WindowRegistry.FormStates(MFC_WINDOW_OBJECT_KEY).Sottomodalita_comunicazione
+        If MelriZaCommonModule.FormStates(MFC_WINDOW_OBJECT_KEY).LogEnable Then
+            If (Not MelriZaCommonModule.ItemControllers(MFC_WINDOW_OBJECT_KEY).IsFlagged) Then
+                Select Case MelriZaCommonModule.FormStates(MFC_WINDOW_OBJECT_KEY).Sottomodalita_comunicazione
                     Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE
                         ' With no window objects, neither flag is set, so iconaclock and pgif keep
                         ' the caller's values and only ppag is assigned.
-                        If WindowRegistry.FormStates(MFC_WINDOW_OBJECT_KEY).QuantitaOggettiFinestra > 0 Then
+                        If MelriZaCommonModule.FormStates(MFC_WINDOW_OBJECT_KEY).QuantitaOggettiFinestra > 0 Then
 
                             ' Only the first control in the cache decides, because of the Exit
                             ' For. Types 104 and 105 suppress the clock and frame icons.
-                            For Each tempKey As CtrlWinClass In WindowRegistry.ControlCache(MFC_WINDOW_OBJECT_KEY).Values
+                            For Each tempKey As CtrlWinClass In MelriZaCommonModule.ControlCache(MFC_WINDOW_OBJECT_KEY).Values
                                 Select Case tempKey.tipo
                                     Case 104, 105
                                         klistamodificata = True
@@ -359,10 +359,10 @@ Partial Friend Class WinEditorController
                 End If
                 ppag = My.Resources.page
             Else
-                Select Case WindowRegistry.FormStates(MFC_WINDOW_OBJECT_KEY).Sottomodalita_comunicazione
+                Select Case MelriZaCommonModule.FormStates(MFC_WINDOW_OBJECT_KEY).Sottomodalita_comunicazione
                     Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE
-                        If WindowRegistry.FormStates(MFC_WINDOW_OBJECT_KEY).QuantitaOggettiFinestra > 0 Then
-                            For Each tempKey As CtrlWinClass In WindowRegistry.ControlCache(MFC_WINDOW_OBJECT_KEY).Values
+                        If MelriZaCommonModule.FormStates(MFC_WINDOW_OBJECT_KEY).QuantitaOggettiFinestra > 0 Then
+                            For Each tempKey As CtrlWinClass In MelriZaCommonModule.ControlCache(MFC_WINDOW_OBJECT_KEY).Values
                                 Select Case tempKey.tipo
                                     Case 104, 105
                                         issubscadaeditmod = False
@@ -474,10 +474,10 @@ Partial Friend Class WinEditorController
         AddHandler BackPictureBox.MouseDown, AddressOf OnAreaMouseDown
         ContentPanel.Controls.Add(BackPictureBox)
 
-        _rangeMin = New WindowRegistry.FramedRectangle With {.BorderPen = Pens.Red, .FillBrush = Brushes.Red, .IsVisible = False}
-        _leftRect = New WindowRegistry.FramedRectangle With {.BorderPen = Pens.Red, .FillBrush = Brushes.Red, .IsVisible = False}
-        _bottomRect = New WindowRegistry.FramedRectangle With {.BorderPen = Pens.Red, .FillBrush = Brushes.Red, .IsVisible = False}
-        _rangeDefault = New WindowRegistry.FramedRectangle With {.BorderPen = Pens.Red, .FillBrush = Brushes.Red, .IsVisible = False}
+        _rangeMin = New MelriZaCommonModule.FramedRectangle With {.BorderPen = Pens.Red, .FillBrush = Brushes.Red, .IsVisible = False}
+        _leftRect = New MelriZaCommonModule.FramedRectangle With {.BorderPen = Pens.Red, .FillBrush = Brushes.Red, .IsVisible = False}
+        _bottomRect = New MelriZaCommonModule.FramedRectangle With {.BorderPen = Pens.Red, .FillBrush = Brushes.Red, .IsVisible = False}
+        _rangeDefault = New MelriZaCommonModule.FramedRectangle With {.BorderPen = Pens.Red, .FillBrush = Brushes.Red, .IsVisible = False}
 
         ContentPanel.RollToolBar_R.Visible = False
         ContentPanel.RollToolBar_R.Height = 25
@@ -488,7 +488,7 @@ Partial Friend Class WinEditorController
         _loadingPicture = New PictureBox With {.Name = "EvidenziatoreErrore", .TabStop = False, .Visible = False, .BackColor = Color.Red}
         ContentPanel.Controls.Add(_loadingPicture)
 
-        For Each tempKey As CtrlWinClass In WindowRegistry.ControlCache(MFC_WINDOW_OBJECT_KEY).Values
+        For Each tempKey As CtrlWinClass In MelriZaCommonModule.ControlCache(MFC_WINDOW_OBJECT_KEY).Values
             BuildControl(tempKey)
         Next
 
@@ -500,7 +500,7 @@ Partial Friend Class WinEditorController
         ' The label table is reset here too, so entries must be added after this setup.
         ReDim LineConfigs(0)
         FormTools.FormController.HideForm(False)
-        WindowRegistry.FormStates(MFC_WINDOW_OBJECT_KEY).StatoLogEnable_StripChart = False
+        MelriZaCommonModule.FormStates(MFC_WINDOW_OBJECT_KEY).StatoLogEnable_StripChart = False
     End Sub
 
     Public Sub OnSliderParentEvent(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -525,7 +525,7 @@ Partial Friend Class WinEditorController
 
             ' By default the change is applied at once only when PrintCopies is 1. A control with
             ' CustomSliderManagement uses its own setting instead.
-            Dim ManageSliderChangeCondition As Boolean = (WindowRegistry.PrintCopies = 1)
+            Dim ManageSliderChangeCondition As Boolean = (MelriZaCommonModule.PrintCopies = 1)
 
             If kCurrentTag_.CustomSliderManagement Then
                 ManageSliderChangeCondition = kCurrentTag_.SliderChangeInstantlyApplied

@@ -31,7 +31,7 @@ Namespace VEAXKUri1SumupvQThgK
                 MainWindowModule.IsUpdating = False
                 AppContext.AppContext.LockSDI = False
                 PollingModule.WaitForPendingWorker()
-                Dim Ris As MsgBoxResult = MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.Language, AppContext.AppContext.MessageStyle, AppState.OperatorName, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, 300, New String() {StatusLabel.ToolTipText})
+                Dim Ris As MsgBoxResult = MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.Language, AppContext.AppContext.MessageStyle, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, 300, New String() {StatusLabel.ToolTipText})
                 If Ris = MsgBoxResult.Yes Then
                     Dim X = ""
                     Dim Y = 0
@@ -47,14 +47,14 @@ Namespace VEAXKUri1SumupvQThgK
                         ' The lock is released right after the scan, whether it succeeded or not.
                         AppContext.AppContext.ELENCO_DriverECT(0).ECTCommObj.SCO_Client_UnLockForMe()
                         If Riuscito = False Then
-                            MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.Language, AppContext.AppContext.MessageStyle, AppState.OperatorName, MsgBoxStyle.Exclamation, 301, Nothing)
+                            MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.Language, AppContext.AppContext.MessageStyle, MelriZaCommonModule.OperatorName, MsgBoxStyle.Exclamation, 301, Nothing)
                         Else
                             'Chiedo se effettuare il reset per rendere efficaci subito le modifiche
                             Dim Ris2 As MsgBoxResult
                             If Z1 Then
-                                Ris2 = MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.Language, AppContext.AppContext.MessageStyle, AppState.OperatorName, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, 302, New String() {X})
+                                Ris2 = MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.Language, AppContext.AppContext.MessageStyle, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, 302, New String() {X})
                             Else
-                                Ris2 = MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.Language, AppContext.AppContext.MessageStyle, AppState.OperatorName, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, 303, New String() {X})
+                                Ris2 = MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.Language, AppContext.AppContext.MessageStyle, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, 303, New String() {X})
                             End If
                             If Ris2 = MsgBoxResult.Yes Then
                                 If AppContext.AppContext.DeviceCatalog.ResetMainDevice(AppContext.AppContext.NoEvent, Y) Then
@@ -65,7 +65,7 @@ Namespace VEAXKUri1SumupvQThgK
                             End If
                         End If
                     Else
-                        MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.Language, AppContext.AppContext.MessageStyle, AppState.OperatorName, MsgBoxStyle.Exclamation, 304, Nothing)
+                        MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.Language, AppContext.AppContext.MessageStyle, MelriZaCommonModule.OperatorName, MsgBoxStyle.Exclamation, 304, Nothing)
                     End If
                 End If
                 AppContext.AppContext.LockSDI = True
@@ -76,7 +76,7 @@ Namespace VEAXKUri1SumupvQThgK
         End Sub
         Private Sub OnMouseLeftClick(ByVal sender As Object, ByVal e As MouseEventArgs)
             If e.Button = MouseButtons.Left Then
-                If AppState.IsFormPending = True Then Exit Sub
+                If MelriZaCommonModule.IsFormPending = True Then Exit Sub
                 BeginMoveSelection()
             End If
         End Sub
@@ -105,45 +105,45 @@ Namespace VEAXKUri1SumupvQThgK
             ' gathered during this call.
             missingNames.Clear()
             Dim Risultato As Boolean = True
-            If AppState.FormStates(WindowIndex).Base.DeviceCompleFileName_full = "" Then
+            If MelriZaCommonModule.FormStates(WindowIndex).Base.DeviceCompleFileName_full = "" Then
                 Return False
             End If
             Dim Coord_X = 0
             Dim Coord_Y = 0
             Dim maxLargh = 0
             ' If setCurrentDtb fails, no control is laid out and the result stays True.
-            If AppState.FormStates(WindowIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.NoEvent, AppState.FormStates(WindowIndex).Base.DeviceCompleFileName_full, AppContext.AppContext.DeviceCatalog) Then
+            If MelriZaCommonModule.FormStates(WindowIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.NoEvent, MelriZaCommonModule.FormStates(WindowIndex).Base.DeviceCompleFileName_full, AppContext.AppContext.DeviceCatalog) Then
                 Dim DeviceNameOUTPUT As String = ""
                 Dim NO_MACHING_ASSOCIATION_FOUND = False
-                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.ELENCO_DriverECT(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, AppState.IsGridVisible, NO_MACHING_ASSOCIATION_FOUND, True, True, AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, _
-                                                            AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, _
-                                                            AppState.FormStates(WindowIndex).Base.DeviceCompleFileName_full, DeviceNameOUTPUT)
+                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.ELENCO_DriverECT(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, NO_MACHING_ASSOCIATION_FOUND, True, True, MelriZaCommonModule.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, _
+                                                            MelriZaCommonModule.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, _
+                                                            MelriZaCommonModule.FormStates(WindowIndex).Base.DeviceCompleFileName_full, DeviceNameOUTPUT)
 
-                CalibrationTools.LoadColorSettings(AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
+                CalibrationTools.LoadColorSettings(MelriZaCommonModule.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
                 Dim dtb As DataTable
                 ' 103 selects values, 104 curves and 105 maps; any other type returns False before
                 ' any control is touched.
-                Select Case AppState.FormStates(WindowIndex).CalibrationListType
+                Select Case MelriZaCommonModule.FormStates(WindowIndex).CalibrationListType
                     Case 103
-                        dtb = AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationValues")
+                        dtb = MelriZaCommonModule.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationValues")
                     Case 104
-                        dtb = AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationCurves")
+                        dtb = MelriZaCommonModule.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationCurves")
                     Case 105
-                        dtb = AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationMaps")
+                        dtb = MelriZaCommonModule.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationMaps")
                     Case Else
                         Risultato = False
                         Return Risultato
                 End Select
                 Dim MaxLargh_specifica = 0
                 Dim ControlFound As Boolean
-                For Each CtrlWin In AppState.ControlCache(WindowIndex).Values
+                For Each CtrlWin In MelriZaCommonModule.ControlCache(WindowIndex).Values
                     CtrlWin.DbMisBasePuro_set(DeviceNameOUTPUT)
-                    If TryLoadCalibration(AppContext.AppContext.MainForm, CtrlWin, dtb, AppState.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, DeviceNameOUTPUT) = False Then
+                    If TryLoadCalibration(AppContext.AppContext.MainForm, CtrlWin, dtb, MelriZaCommonModule.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, DeviceNameOUTPUT) = False Then
                         missingNames.Add(CtrlWin.VarAddressAndSize.VarSource.FactoryName)
                         ' A missing value still gets a control, retyped to 110 and titled with its
                         ' factory name. A missing curve ends the loop with False, and a missing
                         ' map returns at once.
-                        Select Case AppState.FormStates(WindowIndex).CalibrationListType
+                        Select Case MelriZaCommonModule.FormStates(WindowIndex).CalibrationListType
                             Case 103
                                 CtrlWin.tipo = 110
                                 CtrlWin.CustomTitle = CtrlWin.VarAddressAndSize.VarSource.FactoryName
@@ -160,7 +160,7 @@ Namespace VEAXKUri1SumupvQThgK
                         End Select
 
                     Else
-                        CtrlWin.tipo = AppState.FormStates(WindowIndex).CalibrationListType
+                        CtrlWin.tipo = MelriZaCommonModule.FormStates(WindowIndex).CalibrationListType
                         CtrlWin.AbilitatoAllaComunicazione = True
                     End If
                     ' Positions are in grid units; for example, Coord_Y 32 with GridSizeX 2 gives
@@ -196,9 +196,9 @@ Namespace VEAXKUri1SumupvQThgK
                     End If
                     Dim ListaDesCateg As DataRow() = calibrationDb.Tables("CalibrationTypes").Select(NomeDato)
                     If ListaDesCateg.Length > 1 Then
-                        Dim MessaggioExtra = " (" & Path.GetFileNameWithoutExtension(AppState.FormStates(formIndex).DatabaseName).Trim & ", " & itemName & ")"
-                        Dim FRM As New frmDescriptorType(MessaggioExtra, descriptorMode) With {.DeviceName = AppState.FormStates(formIndex).Base.Devicename}
-                        FRM.DeviceGroup.Text = AppState.FormStates(formIndex).Base.DeviceShortName_base
+                        Dim MessaggioExtra = " (" & Path.GetFileNameWithoutExtension(MelriZaCommonModule.FormStates(formIndex).DatabaseName).Trim & ", " & itemName & ")"
+                        Dim FRM As New frmDescriptorType(MessaggioExtra, descriptorMode) With {.DeviceName = MelriZaCommonModule.FormStates(formIndex).Base.Devicename}
+                        FRM.DeviceGroup.Text = MelriZaCommonModule.FormStates(formIndex).Base.DeviceShortName_base
                         FRM.MyDb = calibrationDb
                         FRM.Categoria = category
                         ' The operator-level macro skip flag is forced on only while the selection
@@ -218,11 +218,11 @@ Namespace VEAXKUri1SumupvQThgK
                         descriptorName = ListaDesCateg(0)("ID")
                         Result = Windows.Forms.DialogResult.OK
                     Else
-                        Dim ris As MsgBoxResult = MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.Language, AppContext.AppContext.MessageStyle, AppState.OperatorName, MsgBoxStyle.OkOnly, 43, New String() {})
+                        Dim ris As MsgBoxResult = MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.Language, AppContext.AppContext.MessageStyle, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 43, New String() {})
                         'Non definito un tipo di dato nel DB Calibration, per la categoria di dati corrente
                     End If
                 Else
-                    Dim ris As MsgBoxResult = MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.Language, AppContext.AppContext.MessageStyle, AppState.OperatorName, MsgBoxStyle.OkOnly, 43, New String() {})
+                    Dim ris As MsgBoxResult = MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.Language, AppContext.AppContext.MessageStyle, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 43, New String() {})
                     'Il database Calibrations è inizializzato, su questo dispositivo, senza il necessario set di dati standard
                 End If
 

@@ -393,5 +393,36 @@ Partial Friend Module MelriZaCommonModule
 
     End Enum
 
+    Public CFG_AUTORESTORE As Boolean
+    Public ContinuousPolling As Boolean
+    Public DatabaseInUse As Boolean
+    Public IsClosing As Boolean
+    Public MaximizePending As Boolean
+    Public ReloadAllRequested As Boolean
+    Public DefaultFontValue As Font
+    Public DisplayFont As Font
+    Public FontControlliVirtuali As Font
+    Public Fonte_Testo_Title As Font
+    Public MarkerColor As Color
+    Public DisplayPreviewEnable As Integer
+    Public DisplayPreviewImageMaxSize As Integer
+    Public LastConnectionCheckTicks As Integer
+    Public StripChartStartTick As Integer
+    Public kCeraFEvBTv As Integer
+    Public nomeapparato() As String = New String() {}
+    Public FixedAreaContainer As UserControlTabContainer
+    Public FixedPageContainer As UserControlTabContainer
+
+    ''' <summary>
+    ''' One byte to read from a device: FileChecksum holds the last address of its block.
+    ''' </summary>
+    Public Structure ReadRangeEntry
+        Public FileName As String
+        Public StartAddress As UInt32
+        Public FileChecksum As UInt32
+    End Structure
+
+    Public ReadRanges(1000) As ReadRangeEntry
+
 End Module
 End Namespace

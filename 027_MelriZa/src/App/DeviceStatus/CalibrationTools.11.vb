@@ -23,7 +23,7 @@ Partial Module CalibrationTools
         ' index 1.
         ReDim ExcludedTitles(0)
         Dim mislist As New List(Of String)
-        For Each dw As Dictionary(Of Integer, CtrlWinClass) In W7kHE9rWcbWLx9JQ3mTM.AppState.ControlCache.Values
+        For Each dw As Dictionary(Of Integer, CtrlWinClass) In MelriZaCommonModule.ControlCache.Values
             For Each k As CtrlWinClass In dw.Values
                 ' b = -1 matches every window index.
                 If k.windowindex = b Or b = -1 Then
@@ -42,10 +42,10 @@ Partial Module CalibrationTools
                                     ' returns True.
                                     ReDim Preserve ExcludedTitles(UBound(ExcludedTitles) + 1)
                                     ExcludedTitles(UBound(ExcludedTitles)) = AppContext.AppContext.GetTranslation("frmInfoECU", "DEVICENAME", Nothing) & " " & nomeFile
-                                    If W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(k.windowindex).setCurrentDtb(AppContext.AppContext.CurrentDtb, AppContext.AppContext.NoDb, devicename, AppContext.AppContext.DeviceCatalog) = True Then
+                                    If MelriZaCommonModule.FormStates(k.windowindex).setCurrentDtb(AppContext.AppContext.CurrentDtb, AppContext.AppContext.NoDb, devicename, AppContext.AppContext.DeviceCatalog) = True Then
                                         Dim misbasepuro As String = ""
                                         Dim DeviceIsEncrypted As Boolean = False
-                                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.EcuList(0).PelveDex, ClientHelpers.ClientUtilityModule.DeviceKeyList, W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible, DeviceIsEncrypted, True, True, W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, k.DbMisCompleto_get, misbasepuro)
+                                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.EcuList(0).PelveDex, ClientHelpers.ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, DeviceIsEncrypted, True, True, MelriZaCommonModule.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, k.DbMisCompleto_get, misbasepuro)
                                         ' Store the base name before the DevIDVAR lookup and
                                         ' FormatVectorValues below, which read it back through
                                         ' DbMisBasePuro_get.
@@ -53,16 +53,16 @@ Partial Module CalibrationTools
                                         ReDim Preserve ExcludedTitles(UBound(ExcludedTitles) + 1)
                                         ' Rows(0) expects TabCan to hold at least one row, or this
                                         ' throws.
-                                        ExcludedTitles(UBound(ExcludedTitles)) = AppContext.AppContext.GetTranslation("frmInfoECU", "DESCRIPTION", Nothing) & " " & W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("TabCan").Rows(0).Item("Descrizione")
-                                        Dim TabCh As DataTable = W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels")
+                                        ExcludedTitles(UBound(ExcludedTitles)) = AppContext.AppContext.GetTranslation("frmInfoECU", "DESCRIPTION", Nothing) & " " & MelriZaCommonModule.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("TabCan").Rows(0).Item("Descrizione")
+                                        Dim TabCh As DataTable = MelriZaCommonModule.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels")
                                         ' Keep this call before the DeviceInformation table is
                                         ' read from the same dataset.
-                                        CreadeviceInformationDaTabCanInfo(W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppContext.AppContext.EcuList(0).PelveDex.DevIDVAR(k.DbMisBasePuro_get).ElfOriented)
+                                        CreadeviceInformationDaTabCanInfo(MelriZaCommonModule.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppContext.AppContext.EcuList(0).PelveDex.DevIDVAR(k.DbMisBasePuro_get).ElfOriented)
                                         Dim ReportStructure As String = ""
                                         Dim DeviceDescription As String = ""
-                                        Dim TabDevInfo As DataTable = W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("DeviceInformation")
+                                        Dim TabDevInfo As DataTable = MelriZaCommonModule.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("DeviceInformation")
                                         ReportStructure = TabDevInfo.Rows(0).Item("ReportStructure")
-                                        DeviceDescription = FormatVectorValues(ReportStructure, W7kHE9rWcbWLx9JQ3mTM.AppState.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso, k.DbMisBasePuro_get, TabCh)
+                                        DeviceDescription = FormatVectorValues(ReportStructure, MelriZaCommonModule.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso, k.DbMisBasePuro_get, TabCh)
                                         ReDim Preserve ExcludedTitles(UBound(ExcludedTitles) + 1)
                                         ExcludedTitles(UBound(ExcludedTitles)) = DeviceDescription
                                         ReDim Preserve ExcludedTitles(UBound(ExcludedTitles) + 1)
@@ -87,8 +87,8 @@ Partial Module CalibrationTools
         'serve a contare tutti i controlli delle finestre aperte abilitati alla comunicazione e aggiornabili
         Dim Ret As Short = 0
         Dim dic As Dictionary(Of Integer, CtrlWinClass)
-        If W7kHE9rWcbWLx9JQ3mTM.AppState.ControlCache.ContainsKey(b) Then
-            dic = W7kHE9rWcbWLx9JQ3mTM.AppState.ControlCache(b)
+        If MelriZaCommonModule.ControlCache.ContainsKey(b) Then
+            dic = MelriZaCommonModule.ControlCache(b)
 
             For Each k As CtrlWinClass In dic.Values
                 If k.AbilitatoAllaComunicazione Then

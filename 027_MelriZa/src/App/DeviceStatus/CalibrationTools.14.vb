@@ -28,21 +28,21 @@ Partial Module CalibrationTools
 		' The existence check uses the path with the multi-device suffix removed, but the name
 		' kept comes from the full path, suffix included. A missing file gives an empty name,
 		' which still takes part in the comparison below.
-		If System.IO.File.Exists(AppContext.AppContext.DeviceCatalog.CleanMultiDeviceSuffix(AppState.FormStates(pageIndex).Base.DeviceCompleFileName_full)) Then
+		If System.IO.File.Exists(AppContext.AppContext.DeviceCatalog.CleanMultiDeviceSuffix(MelriZaCommonModule.FormStates(pageIndex).Base.DeviceCompleFileName_full)) Then
 			Dim str As String
-			str = AppState.FormStates(pageIndex).Base.DeviceCompleFileName_full
+			str = MelriZaCommonModule.FormStates(pageIndex).Base.DeviceCompleFileName_full
 			calibrationInfo.FullDeviceNameWithMultiIDAndElf = System.IO.Path.GetFileNameWithoutExtension(str)
 		Else
 			calibrationInfo.FullDeviceNameWithMultiIDAndElf = ""
 		End If
 
-		calibrationInfo.CalibrationType = AppState.FormStates(pageIndex).Base.DescriptorCategory
-		calibrationInfo.Descriptor = AppState.FormStates(pageIndex).Base.Descriptor
-		calibrationInfo.CalibrationIndex1based = AppState.FormStates(pageIndex).Base.Calibration1BasedIndex
-		calibrationInfo.CalibrationStartAddress = AppState.FormStates(pageIndex).Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue
-		calibrationInfo.CalibrationSize = AppState.FormStates(pageIndex).Base.num_bytes_tabella
-		calibrationInfo.DD_ByteUpdateDelay = AppState.FormStates(pageIndex).Base.DD_ByteUpdateDelay
-		calibrationInfo.DD_PageSize = AppState.FormStates(pageIndex).Base.DD_PageSize
+		calibrationInfo.CalibrationType = MelriZaCommonModule.FormStates(pageIndex).Base.DescriptorCategory
+		calibrationInfo.Descriptor = MelriZaCommonModule.FormStates(pageIndex).Base.Descriptor
+		calibrationInfo.CalibrationIndex1based = MelriZaCommonModule.FormStates(pageIndex).Base.Calibration1BasedIndex
+		calibrationInfo.CalibrationStartAddress = MelriZaCommonModule.FormStates(pageIndex).Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue
+		calibrationInfo.CalibrationSize = MelriZaCommonModule.FormStates(pageIndex).Base.num_bytes_tabella
+		calibrationInfo.DD_ByteUpdateDelay = MelriZaCommonModule.FormStates(pageIndex).Base.DD_ByteUpdateDelay
+		calibrationInfo.DD_PageSize = MelriZaCommonModule.FormStates(pageIndex).Base.DD_PageSize
 
 		' this is for handling the case of multiple simultaneous instances.
 		' the same layer file would be handled differently
@@ -51,10 +51,10 @@ Partial Module CalibrationTools
 
 		' A stored GUID is reused so every record for this page carries the same ECTObjectGUID; a
 		' fresh one is made only while none is stored.
-		If (CStr(AppState.FormStates(pageIndex).CalibrazionePassaggio.ECTObjectGUID).Trim = "") Then
+		If (CStr(MelriZaCommonModule.FormStates(pageIndex).CalibrazionePassaggio.ECTObjectGUID).Trim = "") Then
 			calibrationInfo.ECTObjectGUID = System.Guid.NewGuid.ToString
 		Else
-			calibrationInfo.ECTObjectGUID = AppState.FormStates(pageIndex).CalibrazionePassaggio.ECTObjectGUID
+			calibrationInfo.ECTObjectGUID = MelriZaCommonModule.FormStates(pageIndex).CalibrazionePassaggio.ECTObjectGUID
 		End If
 		calibrationInfo.ECTModifierClientID = 3
 
@@ -63,32 +63,32 @@ Partial Module CalibrationTools
 
 		' Only these six fields decide whether anything is sent. A change to CalibrationType or
 		' CalibrationIndex1based alone sends nothing and leaves the stored record as it was.
-		If (CStr(AppState.FormStates(pageIndex).CalibrazionePassaggio.FullDeviceNameWithMultiIDAndElf).Trim <> CStr(calibrationInfo.FullDeviceNameWithMultiIDAndElf).Trim) _
-		Or (CStr(AppState.FormStates(pageIndex).CalibrazionePassaggio.Descriptor).Trim <> CStr(calibrationInfo.Descriptor).Trim) _
-		Or AppState.FormStates(pageIndex).CalibrazionePassaggio.CalibrationStartAddress <> calibrationInfo.CalibrationStartAddress _
-		Or AppState.FormStates(pageIndex).CalibrazionePassaggio.CalibrationSize <> calibrationInfo.CalibrationSize _
-		Or AppState.FormStates(pageIndex).CalibrazionePassaggio.DD_ByteUpdateDelay <> calibrationInfo.DD_ByteUpdateDelay _
-		Or AppState.FormStates(pageIndex).CalibrazionePassaggio.DD_PageSize <> calibrationInfo.DD_PageSize _
+		If (CStr(MelriZaCommonModule.FormStates(pageIndex).CalibrazionePassaggio.FullDeviceNameWithMultiIDAndElf).Trim <> CStr(calibrationInfo.FullDeviceNameWithMultiIDAndElf).Trim) _
+		Or (CStr(MelriZaCommonModule.FormStates(pageIndex).CalibrazionePassaggio.Descriptor).Trim <> CStr(calibrationInfo.Descriptor).Trim) _
+		Or MelriZaCommonModule.FormStates(pageIndex).CalibrazionePassaggio.CalibrationStartAddress <> calibrationInfo.CalibrationStartAddress _
+		Or MelriZaCommonModule.FormStates(pageIndex).CalibrazionePassaggio.CalibrationSize <> calibrationInfo.CalibrationSize _
+		Or MelriZaCommonModule.FormStates(pageIndex).CalibrazionePassaggio.DD_ByteUpdateDelay <> calibrationInfo.DD_ByteUpdateDelay _
+		Or MelriZaCommonModule.FormStates(pageIndex).CalibrazionePassaggio.DD_PageSize <> calibrationInfo.DD_PageSize _
 		Then
 			' trasmetti la linea se applicabile
 
-			If CStr(AppState.FormStates(pageIndex).CalibrazionePassaggio.ECTObjectGUID).Trim <> "" Then
+			If CStr(MelriZaCommonModule.FormStates(pageIndex).CalibrazionePassaggio.ECTObjectGUID).Trim <> "" Then
 				' Code 1100 goes out with the previously stored record before it is replaced, and
 				' only if that record already had a GUID, so the first record for a page sends
 				' only 1000.
-				CalibrationMessaging.CalibrationNotifier.SendCalibrationDataToMainMenu(AppState.FormStates(pageIndex).CalibrazionePassaggio, 1100, Nothing)
+				CalibrationMessaging.CalibrationNotifier.SendCalibrationDataToMainMenu(MelriZaCommonModule.FormStates(pageIndex).CalibrazionePassaggio, 1100, Nothing)
 			End If
 
 			' invia la modifica
-			AppState.FormStates(pageIndex).CalibrazionePassaggio = New EvneZa.PassaggioDatiEditazioneCalibrazione
+			MelriZaCommonModule.FormStates(pageIndex).CalibrazionePassaggio = New EvneZa.PassaggioDatiEditazioneCalibrazione
 			' The stored record becomes a new instance filled from the byte form of
 			' calibrationInfo, not calibrationInfo itself.
 			Dim c() As Byte = calibrationInfo.ToByteArray		 ' caricamento memoria
 
-			AppState.FormStates(pageIndex).CalibrazionePassaggio.FromByteArray( _
+			MelriZaCommonModule.FormStates(pageIndex).CalibrazionePassaggio.FromByteArray( _
 			c)	 'copia la memoria nella struttura
 
-			CalibrationMessaging.CalibrationNotifier.SendCalibrationDataToMainMenu(AppState.FormStates(pageIndex).CalibrazionePassaggio, 1000, Nothing)
+			CalibrationMessaging.CalibrationNotifier.SendCalibrationDataToMainMenu(MelriZaCommonModule.FormStates(pageIndex).CalibrazionePassaggio, 1000, Nothing)
 
 		End If
 
@@ -111,7 +111,7 @@ Partial Module CalibrationTools
 		If ApplicationState.LogService.IsLoggingActive Then
 			If AskBeforeStopping And ApplicationState.LogService.GetOptionFlag(0) = 0 Then
 				Dim noArgs As String() = New String() {}
-				If DialogService.MessageBoxHelper.xMsgBox(AppContext.AppContext.MessageCatalog, AppContext.AppContext.WindowsVer, AppContext.AppContext.NomeVersione, AppState.OperatorName, MsgBoxStyle.YesNo, 200, noArgs) = MsgBoxResult.Yes Then
+				If DialogService.MessageBoxHelper.xMsgBox(AppContext.AppContext.MessageCatalog, AppContext.AppContext.WindowsVer, AppContext.AppContext.NomeVersione, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo, 200, noArgs) = MsgBoxResult.Yes Then
 					ApplicationState.LogService.StopLogging()
 				End If
 			End If
@@ -120,7 +120,7 @@ Partial Module CalibrationTools
 		If ApplicationState.LogService.IsTracingActive Then
 			If AskBeforeStopping And ApplicationState.LogService.GetOptionFlag(1) = 0 Then
 				Dim noArgs As String() = New String() {}
-				If DialogService.MessageBoxHelper.xMsgBox(AppContext.AppContext.MessageCatalog, AppContext.AppContext.WindowsVer, AppContext.AppContext.NomeVersione, AppState.OperatorName, MsgBoxStyle.YesNo, 200, noArgs) = MsgBoxResult.Yes Then
+				If DialogService.MessageBoxHelper.xMsgBox(AppContext.AppContext.MessageCatalog, AppContext.AppContext.WindowsVer, AppContext.AppContext.NomeVersione, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo, 200, noArgs) = MsgBoxResult.Yes Then
 					ApplicationState.LogService.StopTracing()
 				End If
 			End If
@@ -129,7 +129,7 @@ Partial Module CalibrationTools
 		If ApplicationState.LogService.IsRecordingActive Then
 			If AskBeforeStopping And ApplicationState.LogService.GetOptionFlag(4) = 0 Then
 				Dim noArgs As String() = New String() {}
-				If DialogService.MessageBoxHelper.xMsgBox(AppContext.AppContext.MessageCatalog, AppContext.AppContext.WindowsVer, AppContext.AppContext.NomeVersione, AppState.OperatorName, MsgBoxStyle.YesNo, 202, noArgs) = MsgBoxResult.Yes Then
+				If DialogService.MessageBoxHelper.xMsgBox(AppContext.AppContext.MessageCatalog, AppContext.AppContext.WindowsVer, AppContext.AppContext.NomeVersione, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo, 202, noArgs) = MsgBoxResult.Yes Then
 					ApplicationState.LogService.StopRecording()
 				End If
 			End If
@@ -142,7 +142,7 @@ Partial Module CalibrationTools
 	''' </summary>
 	Public Function FindPageByKey(ByVal pageKey As String) As MelriZa.UserControlTabContainer
 
-		For Each container As MelriZa.UserControlTabContainer In AppState.TabContainers
+		For Each container As MelriZa.UserControlTabContainer In MelriZaCommonModule.TabContainers
 			If container.PageKey = pageKey Then
 				Return container
 			End If
@@ -215,9 +215,9 @@ Partial Module CalibrationTools
 	''' </summary>
 	Public Sub SetSmoothingLevel(ByVal pageIndex As Integer, ByVal level As Integer)
 
-		AppState.FormStates(pageIndex).SmoothingLevel = level
+		MelriZaCommonModule.FormStates(pageIndex).SmoothingLevel = level
 		MainWindow.MainWindowModule.SetSmoothingLevel(level, pageIndex)
-		AppState.ItemControllers(pageIndex).RedrawChart(True)
+		MelriZaCommonModule.ItemControllers(pageIndex).RedrawChart(True)
 
 	End Sub
 
@@ -447,11 +447,11 @@ Partial Module CalibrationTools
 
 				If AppContext.AppContext.DeviceCatalog.DevicesDataSet.Tables("Devices").Rows(iIndicePerElaborarectDevice)("Unsupported") Then
 
-					DialogService.MessageBoxHelper.xMsgBox(AppContext.AppContext.MessageCatalog, AppContext.AppContext.WindowsVer, AppContext.AppContext.NomeVersione, AppState.OperatorName, MsgBoxStyle.OkOnly, 147, New String() {localDeviceNameBase})
+					DialogService.MessageBoxHelper.xMsgBox(AppContext.AppContext.MessageCatalog, AppContext.AppContext.WindowsVer, AppContext.AppContext.NomeVersione, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 147, New String() {localDeviceNameBase})
 
 					' ensure to be fresh enough to allow a new load action
-					AppState.FormStates(indexVariableCalibrationDetails).StatoDatiModificati = False
-					AppState.FormStates(indexVariableCalibrationDetails).Loaded = False
+					MelriZaCommonModule.FormStates(indexVariableCalibrationDetails).StatoDatiModificati = False
+					MelriZaCommonModule.FormStates(indexVariableCalibrationDetails).Loaded = False
 
 					Return False
 
@@ -460,30 +460,30 @@ Partial Module CalibrationTools
 
 				' Unknown device: Yes opens the device selection dialog seeded with this record's
 				' descriptor, index, category and list name; No loads nothing.
-				Dim answer As MsgBoxResult = DialogService.MessageBoxHelper.xMsgBox(AppContext.AppContext.MessageCatalog, AppContext.AppContext.WindowsVer, AppContext.AppContext.NomeVersione, AppState.OperatorName, MsgBoxStyle.YesNo, 18, New String() {localDeviceNameBase})
+				Dim answer As MsgBoxResult = DialogService.MessageBoxHelper.xMsgBox(AppContext.AppContext.MessageCatalog, AppContext.AppContext.WindowsVer, AppContext.AppContext.NomeVersione, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo, 18, New String() {localDeviceNameBase})
 
 				If answer = MsgBoxResult.Yes Then
 
-					AppState.CurrentConfig.NewDevice_DeviceFilter = ""
-					AppState.CurrentConfig.NewDevice_RestFilter = 0
-					AppState.CurrentConfig.NewDevice_hTabelle = ""
-					AppState.CurrentConfig.NewDevice_iIndex_0_Based = 0
-					AppState.CurrentConfig.NewDevice_Descriptor = ""
-					AppState.CurrentConfig.NewDevice_SelectedDevice = ""
-					AppState.CurrentConfig.NewDevice_BaseDescription = ""
-					AppState.CurrentConfig.NewDevice_MainDevice = False
-					AppState.CurrentConfig.NewDevice_Abort = True
-					AppState.CurrentConfig.NewDevice_Descriptor_TabellaImmagine = localDecriptorBase
-					AppState.CurrentConfig.NewDevice_NextIndex_0BasedForMultipleSameNameCalibration = localCalibrationNumber_0Based
-					AppState.CurrentConfig.NewDevice_RestCategory = localCategory
-					AppState.CurrentConfig.NewDevice_ListName = localListName
-					AppState.CurrentConfig.NewDevice_NeedToBePrepared = False
+					MelriZaCommonModule.CurrentConfig.NewDevice_DeviceFilter = ""
+					MelriZaCommonModule.CurrentConfig.NewDevice_RestFilter = 0
+					MelriZaCommonModule.CurrentConfig.NewDevice_hTabelle = ""
+					MelriZaCommonModule.CurrentConfig.NewDevice_iIndex_0_Based = 0
+					MelriZaCommonModule.CurrentConfig.NewDevice_Descriptor = ""
+					MelriZaCommonModule.CurrentConfig.NewDevice_SelectedDevice = ""
+					MelriZaCommonModule.CurrentConfig.NewDevice_BaseDescription = ""
+					MelriZaCommonModule.CurrentConfig.NewDevice_MainDevice = False
+					MelriZaCommonModule.CurrentConfig.NewDevice_Abort = True
+					MelriZaCommonModule.CurrentConfig.NewDevice_Descriptor_TabellaImmagine = localDecriptorBase
+					MelriZaCommonModule.CurrentConfig.NewDevice_NextIndex_0BasedForMultipleSameNameCalibration = localCalibrationNumber_0Based
+					MelriZaCommonModule.CurrentConfig.NewDevice_RestCategory = localCategory
+					MelriZaCommonModule.CurrentConfig.NewDevice_ListName = localListName
+					MelriZaCommonModule.CurrentConfig.NewDevice_NeedToBePrepared = False
 
 					' FindDevSelectOnlyOpen is forced on only while the dialog is shown, then
 					' restored to its previous value.
 					Dim previousOnlyOpen As Boolean = AppContext.AppContext.FindDevSelectOnlyOpen
 					AppContext.AppContext.FindDevSelectOnlyOpen = True
-					AppState.RetryCount = indexVariableCalibrationDetails
+					MelriZaCommonModule.RetryCount = indexVariableCalibrationDetails
 
 					' visualizza i device desiderati
 					AppAccessors.AppGateway.Forms.frmDeviceChannel.ShowDialog(AppAccessors.AppGateway.Forms.frmMDI)
@@ -491,25 +491,25 @@ Partial Module CalibrationTools
 					AppContext.AppContext.FindDevSelectOnlyOpen = previousOnlyOpen
 
 					' An empty selection is treated as cancel.
-					If AppState.CurrentConfig.NewDevice_SelectedDevice = "" Then
+					If MelriZaCommonModule.CurrentConfig.NewDevice_SelectedDevice = "" Then
 						' ensure to be fresh enough to allow a new load action
-						AppState.FormStates(indexVariableCalibrationDetails).StatoDatiModificati = False
-						AppState.FormStates(indexVariableCalibrationDetails).Loaded = False
+						MelriZaCommonModule.FormStates(indexVariableCalibrationDetails).StatoDatiModificati = False
+						MelriZaCommonModule.FormStates(indexVariableCalibrationDetails).Loaded = False
 
 						Return False
 					End If
 
-					AppState.CurrentConfig.NewDevice_hTabelle = ""
-					AppState.CurrentConfig.NewDevice_iIndex_0_Based = 0
+					MelriZaCommonModule.CurrentConfig.NewDevice_hTabelle = ""
+					MelriZaCommonModule.CurrentConfig.NewDevice_iIndex_0_Based = 0
 					' The chosen device replaces the name read from the dataset for everything
 					' below.
-					localDeviceNameBase = AppState.CurrentConfig.NewDevice_SelectedDevice
+					localDeviceNameBase = MelriZaCommonModule.CurrentConfig.NewDevice_SelectedDevice
 
 				Else
 
 					' ensure to be fresh enough to allow a new load action
-					AppState.FormStates(indexVariableCalibrationDetails).StatoDatiModificati = False
-					AppState.FormStates(indexVariableCalibrationDetails).Loaded = False
+					MelriZaCommonModule.FormStates(indexVariableCalibrationDetails).StatoDatiModificati = False
+					MelriZaCommonModule.FormStates(indexVariableCalibrationDetails).Loaded = False
 
 					Return False
 
@@ -528,18 +528,18 @@ Partial Module CalibrationTools
 
 		DeviceCompleFileNameNoExt = System.IO.Path.GetFileNameWithoutExtension(DeviceCompleFileName_full)
 
-		AppState.FormStates(indexVariableCalibrationDetails).Base.DeviceShortName_base = localDeviceNameBase
-		AppState.FormStates(indexVariableCalibrationDetails).Base.DeviceCompleFileName_full = DeviceCompleFileName_full
+		MelriZaCommonModule.FormStates(indexVariableCalibrationDetails).Base.DeviceShortName_base = localDeviceNameBase
+		MelriZaCommonModule.FormStates(indexVariableCalibrationDetails).Base.DeviceCompleFileName_full = DeviceCompleFileName_full
 
-		AppState.FormStates(indexVariableCalibrationDetails).Base.Descriptor = localDecriptorBase
+		MelriZaCommonModule.FormStates(indexVariableCalibrationDetails).Base.Descriptor = localDecriptorBase
 
 		' The dataset holds a 0-based number and the page keeps it 1-based, so a row value of 0
 		' becomes 1.
-		AppState.FormStates(indexVariableCalibrationDetails).Base.Calibration1BasedIndex = localCalibrationNumber_0Based + 1
+		MelriZaCommonModule.FormStates(indexVariableCalibrationDetails).Base.Calibration1BasedIndex = localCalibrationNumber_0Based + 1
 
-		AppState.FormStates(indexVariableCalibrationDetails).Base.DescriptorCategory = localCategory
+		MelriZaCommonModule.FormStates(indexVariableCalibrationDetails).Base.DescriptorCategory = localCategory
 
-		AppState.FormStates(indexVariableCalibrationDetails).CalibrationListType = localListType
+		MelriZaCommonModule.FormStates(indexVariableCalibrationDetails).CalibrationListType = localListType
 
 
 		Return True

@@ -258,7 +258,7 @@ Partial Module CalibrationTools
     Public Function FindControlByKey(ByVal key As String, Optional ByRef found As Boolean = False) As CtrlWinClass
         found = False
         ' The first match across all groups is returned.
-        For Each windowGroup As Dictionary(Of Integer, CtrlWinClass) In W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.ControlCache.Values
+        For Each windowGroup As Dictionary(Of Integer, CtrlWinClass) In MelriZaCommonModule.ControlCache.Values
             For Each ctrlWin As CtrlWinClass In windowGroup.Values
                 If ctrlWin.MyKeyInCollection = key Then
                     found = True

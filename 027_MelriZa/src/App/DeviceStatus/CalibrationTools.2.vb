@@ -69,12 +69,12 @@ Partial Module CalibrationTools
         DatabaseFileExtension = ""
         selectedDevicePath = ""
 
-        Dim deviceAliases As List(Of AppState.NameValuePair)
-        Dim resolvedAliases As List(Of AppState.NameValuePair)
-        Dim usedDevices As List(Of AppState.NameValuePair)
-        deviceAliases = New List(Of AppState.NameValuePair)
-        resolvedAliases = New List(Of AppState.NameValuePair)
-        usedDevices = New List(Of AppState.NameValuePair)
+        Dim deviceAliases As List(Of MelriZaCommonModule.NameValuePair)
+        Dim resolvedAliases As List(Of MelriZaCommonModule.NameValuePair)
+        Dim usedDevices As List(Of MelriZaCommonModule.NameValuePair)
+        deviceAliases = New List(Of MelriZaCommonModule.NameValuePair)
+        resolvedAliases = New List(Of MelriZaCommonModule.NameValuePair)
+        usedDevices = New List(Of MelriZaCommonModule.NameValuePair)
 
         Dim dbPassword As String
         dbPassword = ""
@@ -130,7 +130,7 @@ Partial Module CalibrationTools
         msPause(10)
         PollingModule.WaitForPendingWorker()
 
-        AppState.IsDefaultLayout = True
+        MelriZaCommonModule.IsDefaultLayout = True
 
         Dim dbPath As String
         Dim winIndex As Short
@@ -143,8 +143,8 @@ Partial Module CalibrationTools
         efiDb = Nothing
         xmlData = Nothing
         If ReadDeviceFlags(dbPath, isFrozen, logEnabled) = False Then
-            AppState.FormStates(winIndex).StatoDatiModificati = False
-            AppState.FormStates(winIndex).Loaded = False
+            MelriZaCommonModule.FormStates(winIndex).StatoDatiModificati = False
+            MelriZaCommonModule.FormStates(winIndex).Loaded = False
             ' A fresh EFITBaseNET is created here even though nothing is opened. The exit block
             ' calls Dispose on efiDb whenever the path ends in .WDB, and a Nothing reference there
             ' would throw.
@@ -152,41 +152,41 @@ Partial Module CalibrationTools
             GoTo UscitaDalloAperturaDb
         End If
 
-        AppState.FormStates(winIndex).RealChild = isRealChild
-        AppState.FormStates(winIndex).Frozen = isFrozen
-        AppState.FormStates(winIndex).LogEnable = logEnabled
+        MelriZaCommonModule.FormStates(winIndex).RealChild = isRealChild
+        MelriZaCommonModule.FormStates(winIndex).Frozen = isFrozen
+        MelriZaCommonModule.FormStates(winIndex).LogEnable = logEnabled
 
-        AppState.FormStates(winIndex).FormWineditorPrimoResize = True
+        MelriZaCommonModule.FormStates(winIndex).FormWineditorPrimoResize = True
 
-        AppState.FormStates(winIndex).OperationCounter = 0
-        AppState.FormStates(winIndex).OperationIndex = 0
+        MelriZaCommonModule.FormStates(winIndex).OperationCounter = 0
+        MelriZaCommonModule.FormStates(winIndex).OperationIndex = 0
 
-        AppState.FormStates(winIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = False
-        AppState.FormStates(winIndex).Flag_disegna_puntini = False
+        MelriZaCommonModule.FormStates(winIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = False
+        MelriZaCommonModule.FormStates(winIndex).Flag_disegna_puntini = False
 
-        AppState.FormStates(winIndex).QuantitaOggettiFinestra = 0
-        AppState.FormStates(winIndex).CommIDListCount = 0
+        MelriZaCommonModule.FormStates(winIndex).QuantitaOggettiFinestra = 0
+        MelriZaCommonModule.FormStates(winIndex).CommIDListCount = 0
 
-        AppState.FormStates(winIndex).ContainerType = containerType
-        AppState.FormStates(winIndex).DatabaseName = UCase(DatabaseFileNameNoPath)
-        AppState.FormStates(winIndex).DatabaseExtension = CStr(".WDB")
+        MelriZaCommonModule.FormStates(winIndex).ContainerType = containerType
+        MelriZaCommonModule.FormStates(winIndex).DatabaseName = UCase(DatabaseFileNameNoPath)
+        MelriZaCommonModule.FormStates(winIndex).DatabaseExtension = CStr(".WDB")
 
-        AppState.FormStates(winIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY
+        MelriZaCommonModule.FormStates(winIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY
 
-        AppState.FormStates(winIndex).Oggetto_focusato = 0
-        AppState.FormStates(winIndex).ultimo_dtb_aperto = ""
-        AppState.FormStates(winIndex).stato_ultima_win_aperta = False
-        AppState.FormStates(winIndex).StatoDatiModificati = False
+        MelriZaCommonModule.FormStates(winIndex).Oggetto_focusato = 0
+        MelriZaCommonModule.FormStates(winIndex).ultimo_dtb_aperto = ""
+        MelriZaCommonModule.FormStates(winIndex).stato_ultima_win_aperta = False
+        MelriZaCommonModule.FormStates(winIndex).StatoDatiModificati = False
 
-        AppState.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset = New DataSet
-        AppState.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.FullPathDatabaseName = ""
-        AppState.FormStates(winIndex).Databasepath = Databasepath
+        MelriZaCommonModule.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset = New DataSet
+        MelriZaCommonModule.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.FullPathDatabaseName = ""
+        MelriZaCommonModule.FormStates(winIndex).Databasepath = Databasepath
 
         If System.IO.Path.GetExtension(dbPath).ToUpper = ".WDB" Then
             efiDb = New EFITBaseNET
             If EFIDbOpen(efiDb, dbPath, openReadOnly, dbPassword, False, False) = False Then
-                AppState.FormStates(winIndex).StatoDatiModificati = False
-                AppState.FormStates(winIndex).Loaded = False
+                MelriZaCommonModule.FormStates(winIndex).StatoDatiModificati = False
+                MelriZaCommonModule.FormStates(winIndex).Loaded = False
                 GoTo UscitaDalloAperturaDb
             End If
 
@@ -198,7 +198,7 @@ Partial Module CalibrationTools
             ' derived the same way.
             If dbPassword = PULISCI_STRINGA(System.Text.Encoding.ASCII.GetString(coolerKey, 0, 100), False) Then
                 isFrozen = True
-                AppState.FormStates(winIndex).Frozen = isFrozen
+                MelriZaCommonModule.FormStates(winIndex).Frozen = isFrozen
             End If
 
             ' WinCfgInfo holds one record with the window bounds in twips, which are divided by
@@ -223,12 +223,12 @@ Partial Module CalibrationTools
             ' The Loggable field overrides the flag read by ReadDeviceFlags. When the field is
             ' absent, it is created and filled with False, stored as "0": Str gives " 0" and Trim
             ' removes the sign space.
-            AppState.FormStates(winIndex).LogEnable = False
+            MelriZaCommonModule.FormStates(winIndex).LogEnable = False
             If efiDb.EFIDtbTableFieldExists("Loggable", 0) Then
-                AppState.FormStates(winIndex).LogEnable = CBool(efiDb.EFIDtbTableRecordSet("Loggable"))
+                MelriZaCommonModule.FormStates(winIndex).LogEnable = CBool(efiDb.EFIDtbTableRecordSet("Loggable"))
             Else
                 efiDb.EFIDtbTableAddField("Loggable", 1, 0)
-                efiDb.EFIDtbTableRecordSet("Loggable") = Trim(Str(CInt(AppState.FormStates(winIndex).LogEnable)))
+                efiDb.EFIDtbTableRecordSet("Loggable") = Trim(Str(CInt(MelriZaCommonModule.FormStates(winIndex).LogEnable)))
             End If
             'Leggo il settaggio del chart dal database
             chartSecondInterval = 8
@@ -248,11 +248,11 @@ Partial Module CalibrationTools
             ' XML pages take Frozen and LogEnable straight from ReadDeviceFlags; Frozen then
             ' decides whether the file text is decrypted.
             If ReadDeviceFlags(dbPath, isFrozen, xmlLogEnabled) Then
-                AppState.FormStates(winIndex).Frozen = isFrozen
-                AppState.FormStates(winIndex).LogEnable = xmlLogEnabled
+                MelriZaCommonModule.FormStates(winIndex).Frozen = isFrozen
+                MelriZaCommonModule.FormStates(winIndex).LogEnable = xmlLogEnabled
             Else
-                AppState.FormStates(winIndex).StatoDatiModificati = False
-                AppState.FormStates(winIndex).Loaded = False
+                MelriZaCommonModule.FormStates(winIndex).StatoDatiModificati = False
+                MelriZaCommonModule.FormStates(winIndex).Loaded = False
                 GoTo UscitaDalloAperturaDb
             End If
 
@@ -269,8 +269,8 @@ Partial Module CalibrationTools
                 While TryOpenFileStream(dbPath, stream, FileMode.Open, FileAccess.Read)
                     If My.Computer.Clock.TickCount - startTick > 5000 Then
                         InstantErrorLog("Device XML read - Can't open stream - file is locked:" & dbPath, True)
-                        AppState.FormStates(winIndex).StatoDatiModificati = False
-                        AppState.FormStates(winIndex).Loaded = False
+                        MelriZaCommonModule.FormStates(winIndex).StatoDatiModificati = False
+                        MelriZaCommonModule.FormStates(winIndex).Loaded = False
                         GoTo UscitaDalloAperturaDb
                     End If
                 End While
@@ -286,8 +286,8 @@ Partial Module CalibrationTools
                         SuperDebugPrint("catch: " & closeEx.Message)
                         InstantErrorLog("Device XML read - can't close stream:" & dbPath, True)
                     End Try
-                    AppState.FormStates(winIndex).StatoDatiModificati = False
-                    AppState.FormStates(winIndex).Loaded = False
+                    MelriZaCommonModule.FormStates(winIndex).StatoDatiModificati = False
+                    MelriZaCommonModule.FormStates(winIndex).Loaded = False
                     GoTo UscitaDalloAperturaDb
                 End Try
 
@@ -319,8 +319,8 @@ Partial Module CalibrationTools
                         SuperDebugPrint("catch: " & closeEx.Message)
                         InstantErrorLog("Device XML read - can't close stream:" & dbPath, True)
                     End Try
-                    AppState.FormStates(winIndex).StatoDatiModificati = False
-                    AppState.FormStates(winIndex).Loaded = False
+                    MelriZaCommonModule.FormStates(winIndex).StatoDatiModificati = False
+                    MelriZaCommonModule.FormStates(winIndex).Loaded = False
                     GoTo UscitaDalloAperturaDb
                 End Try
                 Try
@@ -344,14 +344,14 @@ Partial Module CalibrationTools
                         SuperDebugPrint("catch: " & closeEx.Message)
                         InstantErrorLog("Device XML read - can't close stream:" & dbPath, True)
                     End Try
-                    AppState.FormStates(winIndex).StatoDatiModificati = False
-                    AppState.FormStates(winIndex).Loaded = False
+                    MelriZaCommonModule.FormStates(winIndex).StatoDatiModificati = False
+                    MelriZaCommonModule.FormStates(winIndex).Loaded = False
                     GoTo UscitaDalloAperturaDb
                 End Try
 
             Catch ex As Exception
-                AppState.FormStates(winIndex).StatoDatiModificati = False
-                AppState.FormStates(winIndex).Loaded = False
+                MelriZaCommonModule.FormStates(winIndex).StatoDatiModificati = False
+                MelriZaCommonModule.FormStates(winIndex).Loaded = False
                 GoTo UscitaDalloAperturaDb
             End Try
 
@@ -374,16 +374,16 @@ Partial Module CalibrationTools
         ' previous ChartSecondInterval. For example, 300 leaves it unchanged, while 256 is
         ' accepted.
         If chartSecondInterval >= 2 And chartSecondInterval <= 256 Then
-            AppState.FormStates(winIndex).ChartSecondInterval = chartSecondInterval
+            MelriZaCommonModule.FormStates(winIndex).ChartSecondInterval = chartSecondInterval
         End If
         ' The dock mode is stored without any range check.
-        AppState.FormStates(winIndex).ChartLegendDockMode = legendDockMode
+        MelriZaCommonModule.FormStates(winIndex).ChartLegendDockMode = legendDockMode
 
         ' Smoothing is clamped to 0..10 before it is copied into each control; e.g. 15 becomes 10
         ' and -2 becomes 0.
         If smoothingLevel < 0 Then smoothingLevel = 0
         If smoothingLevel > 10 Then smoothingLevel = 10
-        AppState.FormStates(winIndex).SmoothingLevel = smoothingLevel
+        MelriZaCommonModule.FormStates(winIndex).SmoothingLevel = smoothingLevel
 
         Dim addedColumns As List(Of String)
         addedColumns = New List(Of String)
@@ -431,7 +431,7 @@ Partial Module CalibrationTools
                         Dim aliasFound As Boolean
                         aliasFound = False
 
-                        For Each knownAlias As AppState.NameValuePair In deviceAliases
+                        For Each knownAlias As MelriZaCommonModule.NameValuePair In deviceAliases
                             If Trim(UCase(knownAlias.Value)) = Trim(recordBase.ToUpper) Then
                                 aliasFound = True
                                 Exit For
@@ -440,7 +440,7 @@ Partial Module CalibrationTools
 
                         If aliasFound = False Then
 
-                            Dim newAlias As AppState.NameValuePair
+                            Dim newAlias As MelriZaCommonModule.NameValuePair
 
                             newAlias.Value = recordBase.ToUpper
 
@@ -509,7 +509,7 @@ Partial Module CalibrationTools
                 Dim aliasFound As Boolean
                 aliasFound = False
 
-                For Each knownAlias As AppState.NameValuePair In deviceAliases
+                For Each knownAlias As MelriZaCommonModule.NameValuePair In deviceAliases
                     If Trim(UCase(knownAlias.Value)) = Trim(nameBase.ToUpper) Then
                         aliasFound = True
                         Exit For
@@ -518,7 +518,7 @@ Partial Module CalibrationTools
 
                 If aliasFound = False Then
 
-                    Dim newAlias As AppState.NameValuePair
+                    Dim newAlias As MelriZaCommonModule.NameValuePair
 
                     newAlias.Value = nameBase.ToUpper
 
@@ -534,7 +534,7 @@ Partial Module CalibrationTools
         Dim devicesTable As DataTable
         devicesTable = New DataTable
         devicesTable = AppContext.AppContext.DeviceCatalog.ExpandWithMultiDevice(AppContext.AppContext.DeviceCatalog.DevicesDataSet.Tables("Devices"))
-        For Each deviceAlias As AppState.NameValuePair In deviceAliases
+        For Each deviceAlias As MelriZaCommonModule.NameValuePair In deviceAliases
             For rowIndex As Integer = 0 To devicesTable.Rows.Count - 1
                 ' Only rows with ChildrenCount of 0 or more are considered. The first row whose
                 ' DeviceName matches the alias Description, ignoring case, decides, and later rows
@@ -559,10 +559,10 @@ Partial Module CalibrationTools
             Dim unsupportedArgs() As String
             unsupportedArgs = unsupportedDevices.ToArray
 
-            MessageBoxHelper.ShowMessage(AppContext.AppContext.Session, AppContext.AppContext.MessageCaption, AppContext.AppContext.MessageTable, AppState.OperatorName, MsgBoxStyle.OkOnly, 147, unsupportedArgs)
+            MessageBoxHelper.ShowMessage(AppContext.AppContext.Session, AppContext.AppContext.MessageCaption, AppContext.AppContext.MessageTable, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 147, unsupportedArgs)
 
-            AppState.FormStates(winIndex).StatoDatiModificati = False
-            AppState.FormStates(winIndex).Loaded = False
+            MelriZaCommonModule.FormStates(winIndex).StatoDatiModificati = False
+            MelriZaCommonModule.FormStates(winIndex).Loaded = False
             GoTo UscitaDalloAperturaDb
         End If
 
@@ -722,7 +722,7 @@ Partial Module CalibrationTools
                                         missingDeviceBase = ctrl.DbMisBasePuro_get()
                                         selectedDevicePath = ""
 
-                                        For Each resolvedAlias As AppState.NameValuePair In resolvedAliases
+                                        For Each resolvedAlias As MelriZaCommonModule.NameValuePair In resolvedAliases
                                             If Trim(UCase(resolvedAlias.Key)) = Trim(UCase(ctrl.DbMisCompleto_get())) And resolvedAlias.Description = missingDeviceBase Then
                                                 selectedDevicePath = UCase(resolvedAlias.Value)
                                                 Exit For
@@ -736,54 +736,54 @@ Partial Module CalibrationTools
                                             Dim messageArgs() As String
 
                                             messageArgs = {"[" & ctrl.DbMisCompleto_get() & " - EDI ID =" & Trim(CStr(canAddress)) & "]"}
-                                            answer = MessageBoxHelper.ShowMessage(AppContext.AppContext.Session, AppContext.AppContext.MessageCaption, AppContext.AppContext.MessageTable, AppState.OperatorName, MsgBoxStyle.YesNo, 18, messageArgs)
+                                            answer = MessageBoxHelper.ShowMessage(AppContext.AppContext.Session, AppContext.AppContext.MessageCaption, AppContext.AppContext.MessageTable, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo, 18, messageArgs)
 
                                             If answer = MsgBoxResult.Yes Then
                                                 ' CurrentConfig is the shared input of
                                                 ' frmDeviceChannel, so every field is reset before
                                                 ' showing it. ControlloPuntaStatico is True only for
                                                 ' sliders (type 6).
-                                                AppState.CurrentConfig.ProvenienzaDbDevice = ""
-                                                AppState.CurrentConfig.ResultCode = 0
-                                                AppState.CurrentConfig.BaseDb = missingDeviceBase
-                                                AppState.CurrentConfig.EDIID = canAddress
-                                                AppState.CurrentConfig.DevName = ""
-                                                AppState.CurrentConfig.IDTableName = ""
-                                                AppState.CurrentConfig.InternalDescriptorENIDAndSuchlike = ""
-                                                AppState.CurrentConfig.DbMultiDevice = False
-                                                AppState.CurrentConfig.SettedViaProgram = False
-                                                AppState.CurrentConfig.TableLabel = "Channels"
-                                                AppState.CurrentConfig.ControlloPuntaStatico = ctrl.tipo = 6
+                                                MelriZaCommonModule.CurrentConfig.ProvenienzaDbDevice = ""
+                                                MelriZaCommonModule.CurrentConfig.ResultCode = 0
+                                                MelriZaCommonModule.CurrentConfig.BaseDb = missingDeviceBase
+                                                MelriZaCommonModule.CurrentConfig.EDIID = canAddress
+                                                MelriZaCommonModule.CurrentConfig.DevName = ""
+                                                MelriZaCommonModule.CurrentConfig.IDTableName = ""
+                                                MelriZaCommonModule.CurrentConfig.InternalDescriptorENIDAndSuchlike = ""
+                                                MelriZaCommonModule.CurrentConfig.DbMultiDevice = False
+                                                MelriZaCommonModule.CurrentConfig.SettedViaProgram = False
+                                                MelriZaCommonModule.CurrentConfig.TableLabel = "Channels"
+                                                MelriZaCommonModule.CurrentConfig.ControlloPuntaStatico = ctrl.tipo = 6
                                                 Dim previousDialogMode As Boolean
                                                 ' ChannelDialogMode is forced on for the modal
                                                 ' dialog and restored to its earlier value
                                                 ' afterwards, whatever the operator chose.
                                                 previousDialogMode = AppContext.AppContext.ChannelDialogMode
                                                 AppContext.AppContext.ChannelDialogMode = True
-                                                AppState.RetryCount = winIndex
+                                                MelriZaCommonModule.RetryCount = winIndex
 
                                                 My.Forms.frmDeviceChannel.ShowDialog(My.Forms.frmMDI)
 
                                                 ' Dopo la chiusura del dialog i risultati sono nella configurazione corrente
                                                 AppContext.AppContext.ChannelDialogMode = previousDialogMode
-                                                AppState.CurrentConfig.BaseDb = ""
-                                                AppState.CurrentConfig.EDIID = canAddress
+                                                MelriZaCommonModule.CurrentConfig.BaseDb = ""
+                                                MelriZaCommonModule.CurrentConfig.EDIID = canAddress
                                                 ' The chosen device comes back in
                                                 ' InternalDescriptorENIDAndSuchlike, which was
                                                 ' cleared before the dialog. If the dialog leaves it
                                                 ' empty, the resolved path does not exist and the
                                                 ' load stops below.
-                                                selectedDevicePath = AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_CompleteFormFullPath_FromUnknown(AppState.CurrentConfig.InternalDescriptorENIDAndSuchlike)
+                                                selectedDevicePath = AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_CompleteFormFullPath_FromUnknown(MelriZaCommonModule.CurrentConfig.InternalDescriptorENIDAndSuchlike)
                                                 If System.IO.File.Exists(AppContext.AppContext.DeviceCatalog.CleanMultiDeviceSuffix(selectedDevicePath)) Then
 
                                                     ' Picking a replacement marks the page modified.
                                                     ' SetModified receives this flag when the window is
                                                     ' finished, unless chart setup clears it first.
-                                                    AppState.FormStates(winIndex).StatoDatiModificati = True
+                                                    MelriZaCommonModule.FormStates(winIndex).StatoDatiModificati = True
 
                                                     selectedDevicePath = Trim(UCase(selectedDevicePath))
 
-                                                    Dim newResolved As AppState.NameValuePair
+                                                    Dim newResolved As MelriZaCommonModule.NameValuePair
                                                     ' This entry is stored for the lookup above. Key is
                                                     ' the upper-cased DbMisBase, Value is the chosen
                                                     ' path and Description is the missing base.
@@ -792,10 +792,10 @@ Partial Module CalibrationTools
                                                     newResolved.Description = missingDeviceBase
                                                     resolvedAliases.Add(newResolved)
 
-                                                    If AppState.FormStates(winIndex).setCurrentDtb(AppContext.AppContext.Session, AppContext.AppContext.ReadOnlyMode, selectedDevicePath, AppContext.AppContext.DeviceCatalog) Then
+                                                    If MelriZaCommonModule.FormStates(winIndex).setCurrentDtb(AppContext.AppContext.Session, AppContext.AppContext.ReadOnlyMode, selectedDevicePath, AppContext.AppContext.DeviceCatalog) Then
                                                         Dim selectedLocked As Boolean
                                                         selectedLocked = False
-                                                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, AppState.IsGridVisible, selectedLocked, True, True, AppState.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppState.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, selectedDevicePath, deviceBaseName)
+                                                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, selectedLocked, True, True, MelriZaCommonModule.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, selectedDevicePath, deviceBaseName)
                                                     End If
 
                                                 Else
@@ -814,8 +814,8 @@ Partial Module CalibrationTools
                                             For Each loadedCtrl As CtrlWinClass In controls.Values
                                                 RequestCalibrationIfConfigured(loadedCtrl)
                                             Next
-                                            AppState.FormStates(winIndex).StatoDatiModificati = False
-                                            AppState.FormStates(winIndex).Loaded = False
+                                            MelriZaCommonModule.FormStates(winIndex).StatoDatiModificati = False
+                                            MelriZaCommonModule.FormStates(winIndex).Loaded = False
                                             GoTo UscitaDalloAperturaDb
                                         End If
 
@@ -830,10 +830,10 @@ Partial Module CalibrationTools
                                         ' replacement's complete path and description.
                                         ctrl.DbMis_set(dbBase, newComplete, newDescription)
 
-                                        If AppState.FormStates(winIndex).setCurrentDtb(AppContext.AppContext.Session, AppContext.AppContext.ReadOnlyMode, ctrl.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
+                                        If MelriZaCommonModule.FormStates(winIndex).setCurrentDtb(AppContext.AppContext.Session, AppContext.AppContext.ReadOnlyMode, ctrl.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
                                             Dim newLocked As Boolean
                                             newLocked = False
-                                            DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, AppState.IsGridVisible, newLocked, True, True, AppState.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppState.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, ctrl.DbMisCompleto_get(), deviceBaseName)
+                                            DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, newLocked, True, True, MelriZaCommonModule.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, ctrl.DbMisCompleto_get(), deviceBaseName)
                                             firstDeviceBase = deviceBaseName
 
                                         End If
@@ -844,14 +844,14 @@ Partial Module CalibrationTools
                                         ' controls on one device share one load, while alternating
                                         ' devices reload each time.
                                         If UCase(ctrl.DbMisCompleto_get()) <> lastDevicePath Then
-                                            If AppState.FormStates(winIndex).setCurrentDtb(AppContext.AppContext.Session, AppContext.AppContext.ReadOnlyMode, ctrl.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
+                                            If MelriZaCommonModule.FormStates(winIndex).setCurrentDtb(AppContext.AppContext.Session, AppContext.AppContext.ReadOnlyMode, ctrl.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
                                                 Dim currentLocked As Boolean
 
                                                 currentLocked = False
 
                                                 deviceBaseName = ctrl.DbMisBasePuro_get()
 
-                                                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, AppState.IsGridVisible, currentLocked, True, True, AppState.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppState.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, ctrl.DbMisCompleto_get(), deviceBaseName)
+                                                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, currentLocked, True, True, MelriZaCommonModule.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, ctrl.DbMisCompleto_get(), deviceBaseName)
                                                 firstDeviceBase = deviceBaseName
                                             End If
                                             lastDevicePath = UCase(ctrl.DbMisCompleto_get())
@@ -870,7 +870,7 @@ Partial Module CalibrationTools
                                 Dim usedFound As Boolean
                                 usedFound = False
 
-                                For Each usedDevice As AppState.NameValuePair In usedDevices
+                                For Each usedDevice As MelriZaCommonModule.NameValuePair In usedDevices
                                     If Trim(UCase(usedDevice.Value)) = Trim(UCase(ctrl.DbMisCompleto_get())) And usedDevice.Description = ctrl.DbMisBasePuro_get() Then
                                         usedFound = True
                                         Exit For
@@ -878,7 +878,7 @@ Partial Module CalibrationTools
                                 Next
 
                                 If usedFound = False Then
-                                    Dim newUsed As AppState.NameValuePair
+                                    Dim newUsed As MelriZaCommonModule.NameValuePair
                                     newUsed.Value = Trim(UCase(ctrl.DbMisCompleto_get()))
                                     newUsed.Description = ctrl.DbMisBasePuro_get()
                                     newUsed.Key = ""
@@ -925,7 +925,7 @@ Partial Module CalibrationTools
                             fontName = efiDb.EFIDtbTableRecordSet("ControlFontName") ' FontName Testo Valore
                             ' The default size is used when the stored size is zero, negative or
                             ' not numeric, so Font never receives a non-positive size.
-                            fontSize = AppState.DefaultFont.Size ' FontSize Testo Valore
+                            fontSize = MelriZaCommonModule.DefaultFont.Size ' FontSize Testo Valore
                             If CSng(Val(efiDb.EFIDtbTableRecordSet("ControlFontSize"))) > 0 Then
                                 fontSize = CSng(Val(efiDb.EFIDtbTableRecordSet("ControlFontSize"))) ' FontSize Testo Valore
                             End If
@@ -962,16 +962,16 @@ Partial Module CalibrationTools
                             Else
                                 CommandIngresso.SetAddress(CULng(maxAddress))
                             End If
-                            ctrl.VarAddressAndSize.VarSource.FullAddressProperty(AppState.IsGridVisible) = CommandIngresso
+                            ctrl.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible) = CommandIngresso
 
                             Select Case ctrl.tipo
                                 Case 11, 13
                                     ' Memory controls take the larger of ControlMin and
                                     ' ControlAlarm as their size, e.g. 4 and 8 give 8. All other
                                     ' types use 0.
-                                    ctrl.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible) = MaxOfInt(CInt(Val(efiDb.EFIDtbTableRecordSet("ControlMin"))), CInt(Val(efiDb.EFIDtbTableRecordSet("ControlAlarm"))))
+                                    ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = MaxOfInt(CInt(Val(efiDb.EFIDtbTableRecordSet("ControlMin"))), CInt(Val(efiDb.EFIDtbTableRecordSet("ControlAlarm"))))
                                 Case Else
-                                    ctrl.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible) = 0
+                                    ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = 0
                             End Select
 
                             ' ControlWarning holds the base-2 exponent of the bytes shown per dump
@@ -1159,7 +1159,7 @@ Partial Module CalibrationTools
                                     ctrl.CustomConversionANDType = 512
                                 Case 11
                                     If (inputStep And 64) <> 0 Then
-                                        Select Case ctrl.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible)
+                                        Select Case ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)
                                             Case 4, 8
                                                 ctrl.CustomConversionANDType = 0
                                             Case Else
@@ -1175,7 +1175,7 @@ Partial Module CalibrationTools
                                         ctrl.CustomConversionANDType = 1024
                                     Else
                                         If ctrl.DtbELFVarType = 3 Then
-                                            Select Case ctrl.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible)
+                                            Select Case ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)
                                                 Case 4, 8
                                                     ctrl.CustomConversionANDType = 0
                                                 Case Else
@@ -1438,7 +1438,7 @@ Partial Module CalibrationTools
                                     If ctrl.CustomTitle.ToUpper.StartsWith("0X") And (ctrl.tipo = 11 Or ctrl.tipo = 13) Then
                                         If addressText = "" Then
                                             ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.AbsoluteFromELF
-                                            ctrl.VarAddressAndSize.VarSource.FullAddressProperty(AppState.IsGridVisible).SetAddress(ValEsa(ctrl.CustomTitle))
+                                            ctrl.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).SetAddress(ValEsa(ctrl.CustomTitle))
                                         ElseIf IsNumeric(Replace(addressText, "*", "")) Then
                                             ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.StaticByFile
                                             ctrl.VarAddressAndSize.VarSource.StaticTableIndex = CInt(Replace(addressText, "*", ""))
@@ -1460,7 +1460,7 @@ Partial Module CalibrationTools
                                     If (ctrl.CustomTitle.ToUpper.StartsWith("0X") Or ctrl.CustomTitle.ToUpper.Contains("H(*") And ctrl.CustomTitle.EndsWith(")")) And (ctrl.tipo = 11 Or ctrl.tipo = 13) Then
                                         If addressText = "" Then
                                             ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.AbsoluteFromELF
-                                            ctrl.VarAddressAndSize.VarSource.FullAddressProperty(AppState.IsGridVisible).SetAddress(ValEsa(ctrl.CustomTitle))
+                                            ctrl.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).SetAddress(ValEsa(ctrl.CustomTitle))
                                         ElseIf IsNumeric(Replace(addressText, "*", "")) Then
                                             ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.StaticByFile
                                             ctrl.VarAddressAndSize.VarSource.StaticTableIndex = CInt(Replace(addressText, "*", ""))
@@ -1483,7 +1483,7 @@ Partial Module CalibrationTools
                                 ctrl.AlignToDB = True
                             End If
 
-                            AppState.FormStates(winIndex).QuantitaOggettiFinestra = AppState.FormStates(winIndex).QuantitaOggettiFinestra + 1
+                            MelriZaCommonModule.FormStates(winIndex).QuantitaOggettiFinestra = MelriZaCommonModule.FormStates(winIndex).QuantitaOggettiFinestra + 1
                             controls.Add(ctrl.ID, ctrl)
 
                             ctrl.Dispose()
@@ -1517,7 +1517,7 @@ Partial Module CalibrationTools
                 ctrl.CustomTitle = CStr(textRow("CustomTitle"))
                 ReadValueStyle(textRow, ctrl)
                 ctrl.CtrlAggiornabile = True ' DA AGGIORNARE
-                AppState.FormStates(winIndex).QuantitaOggettiFinestra = AppState.FormStates(winIndex).QuantitaOggettiFinestra + 1
+                MelriZaCommonModule.FormStates(winIndex).QuantitaOggettiFinestra = MelriZaCommonModule.FormStates(winIndex).QuantitaOggettiFinestra + 1
                 controls.Add(ctrl.ID, ctrl)
                 ctrl.Dispose()
 
@@ -1535,7 +1535,7 @@ Partial Module CalibrationTools
                     GoTo UscitaDalloAperturaDb
                 End If
 
-                ctrl.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible) = 0
+                ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = 0
                 ctrl.AlignToDB = CBool(valueRow("AlignToDB"))
 
                 ReadCommonValues(valueRow, ctrl)
@@ -1552,7 +1552,7 @@ Partial Module CalibrationTools
                     ctrl.AlignToDB = True
                 End If
 
-                AppState.FormStates(winIndex).QuantitaOggettiFinestra = AppState.FormStates(winIndex).QuantitaOggettiFinestra + 1
+                MelriZaCommonModule.FormStates(winIndex).QuantitaOggettiFinestra = MelriZaCommonModule.FormStates(winIndex).QuantitaOggettiFinestra + 1
                 controls.Add(ctrl.ID, ctrl)
                 ctrl.Dispose()
 
@@ -1585,7 +1585,7 @@ Partial Module CalibrationTools
                     ctrl.AlignToDB = True
                 End If
 
-                AppState.FormStates(winIndex).QuantitaOggettiFinestra = AppState.FormStates(winIndex).QuantitaOggettiFinestra + 1
+                MelriZaCommonModule.FormStates(winIndex).QuantitaOggettiFinestra = MelriZaCommonModule.FormStates(winIndex).QuantitaOggettiFinestra + 1
                 controls.Add(ctrl.ID, ctrl)
                 ctrl.Dispose()
             Next
@@ -1624,7 +1624,7 @@ Partial Module CalibrationTools
                     ctrl.AlignToDB = True
                 End If
 
-                AppState.FormStates(winIndex).QuantitaOggettiFinestra = AppState.FormStates(winIndex).QuantitaOggettiFinestra + 1
+                MelriZaCommonModule.FormStates(winIndex).QuantitaOggettiFinestra = MelriZaCommonModule.FormStates(winIndex).QuantitaOggettiFinestra + 1
                 controls.Add(ctrl.ID, ctrl)
                 ctrl.Dispose()
             Next
@@ -1641,7 +1641,7 @@ Partial Module CalibrationTools
                     GoTo UscitaDalloAperturaDb
                 End If
 
-                ctrl.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible) = 0
+                ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = 0
                 ctrl.AlignToDB = CBool(ledRow("AlignToDB"))
 
                 ReadCommonValues(ledRow, ctrl)
@@ -1650,15 +1650,15 @@ Partial Module CalibrationTools
 
                 ' LED colours come from the device dataset this window holds in
                 ' update_controllo_da_vettore_DbDeviceDiverso at the time the row is read.
-                ApplyMeasureColors(AppState.FormStates(ctrl.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, ctrl)
-                ApplyValueColors(AppState.FormStates(ctrl.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, ctrl)
+                ApplyMeasureColors(MelriZaCommonModule.FormStates(ctrl.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, ctrl)
+                ApplyValueColors(MelriZaCommonModule.FormStates(ctrl.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, ctrl)
 
                 ctrl.CtrlAggiornabile = True ' DA AGGIORNARE
 
                 If (ctrl.CustomScaling.G3 <> 1 Or ctrl.CustomScaling.O3 <> 0) And conversionFormulasExist = False Then
                     ctrl.AlignToDB = True
                 End If
-                AppState.FormStates(winIndex).QuantitaOggettiFinestra = AppState.FormStates(winIndex).QuantitaOggettiFinestra + 1
+                MelriZaCommonModule.FormStates(winIndex).QuantitaOggettiFinestra = MelriZaCommonModule.FormStates(winIndex).QuantitaOggettiFinestra + 1
                 controls.Add(ctrl.ID, ctrl)
                 ctrl.Dispose()
             Next
@@ -1674,7 +1674,7 @@ Partial Module CalibrationTools
                     GoTo UscitaDalloAperturaDb
                 End If
 
-                ctrl.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible) = 0
+                ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = 0
                 ctrl.AlignToDB = CBool(gaugeRow("AlignToDB"))
 
                 ReadCommonValues(gaugeRow, ctrl)
@@ -1686,7 +1686,7 @@ Partial Module CalibrationTools
                 If (ctrl.CustomScaling.G3 <> 1 Or ctrl.CustomScaling.O3 <> 0) And conversionFormulasExist = False Then
                     ctrl.AlignToDB = True
                 End If
-                AppState.FormStates(winIndex).QuantitaOggettiFinestra = AppState.FormStates(winIndex).QuantitaOggettiFinestra + 1
+                MelriZaCommonModule.FormStates(winIndex).QuantitaOggettiFinestra = MelriZaCommonModule.FormStates(winIndex).QuantitaOggettiFinestra + 1
                 controls.Add(ctrl.ID, ctrl)
                 ctrl.Dispose()
             Next
@@ -1703,7 +1703,7 @@ Partial Module CalibrationTools
                     GoTo UscitaDalloAperturaDb
                 End If
 
-                ctrl.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible) = 0
+                ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = 0
                 ctrl.AlignToDB = CBool(sliderRow("AlignToDB"))
 
                 ReadCommonValues(sliderRow, ctrl)
@@ -1717,19 +1717,19 @@ Partial Module CalibrationTools
                 If (ctrl.CustomScaling.G3 <> 1 Or ctrl.CustomScaling.O3 <> 0) And conversionFormulasExist = False Then
                     ctrl.AlignToDB = True
                 End If
-                AppState.FormStates(winIndex).QuantitaOggettiFinestra = AppState.FormStates(winIndex).QuantitaOggettiFinestra + 1
+                MelriZaCommonModule.FormStates(winIndex).QuantitaOggettiFinestra = MelriZaCommonModule.FormStates(winIndex).QuantitaOggettiFinestra + 1
                 controls.Add(ctrl.ID, ctrl)
                 ctrl.Dispose()
             Next
         End If
         ' The built controls are handed to ControlCache under this slot. The slider pass below
         ' reads them from there.
-        AppState.ControlCache.Add(winIndex, controls)
+        MelriZaCommonModule.ControlCache.Add(winIndex, controls)
 
         ' Grid dots are drawn for an empty page, or when the slot's last opened database and state
         ' mark a reopening of this same file.
-        If AppState.FormStates(winIndex).QuantitaOggettiFinestra = 0 Or (AppState.FormStates(winIndex).stato_ultima_win_aperta And AppState.FormStates(winIndex).ultimo_dtb_aperto = dbPath) Then
-            AppState.FormStates(winIndex).Flag_disegna_puntini = True
+        If MelriZaCommonModule.FormStates(winIndex).QuantitaOggettiFinestra = 0 Or (MelriZaCommonModule.FormStates(winIndex).stato_ultima_win_aperta And MelriZaCommonModule.FormStates(winIndex).ultimo_dtb_aperto = dbPath) Then
+            MelriZaCommonModule.FormStates(winIndex).Flag_disegna_puntini = True
         End If
 
         SortWindowComponents(winIndex)
@@ -1737,12 +1737,12 @@ Partial Module CalibrationTools
         ' per pixel gives 67. The window is shown only if CreateWindowForm succeeds; the steps
         ' below run either way.
         If CreateWindowForm(winIndex, CInt(winLeft / AppContext.AppContext.TwipsPerPixelX), CInt(winTop / AppContext.AppContext.TwipsPerPixelY), CInt(winWidth / AppContext.AppContext.TwipsPerPixelX), CInt(winHeight / AppContext.AppContext.TwipsPerPixelY), windowIcon, title, description, databaseFile, False, isRealChild) Then
-            AppState.ItemControllers(winIndex).ShowWindow()
+            MelriZaCommonModule.ItemControllers(winIndex).ShowWindow()
         End If
 
         UpdateCommunicationEnabled(winIndex)
         RefreshWindowControls(winIndex)
-        If AppState.IsGridVisible Then
+        If MelriZaCommonModule.IsGridVisible Then
             PollingModule.RefreshGridChannels()
         End If
         KnobController.RecalculateKnobRanges(winIndex)
@@ -1752,7 +1752,7 @@ Partial Module CalibrationTools
         ' The progress bar counts the page's objects. It is updated at most every 200 ms of clock
         ' ticks, never passes the object count, and is set to its maximum after the loop.
         MainWindowModule.ResetProgressValue(0)
-        MainWindowModule.ResetProgressMaximum(AppState.FormStates(winIndex).QuantitaOggettiFinestra)
+        MainWindowModule.ResetProgressMaximum(MelriZaCommonModule.FormStates(winIndex).QuantitaOggettiFinestra)
         AppContext.AppContext.MainForm.pazienza.Visible = True
 
         ' Aggiorno i controlli realtime al momento della creazione della win
@@ -1762,10 +1762,10 @@ Partial Module CalibrationTools
         progress = 0
         lastProgressTick = My.Computer.Clock.TickCount
 
-        If AppState.ControlCache.ContainsKey(winIndex) Then
+        If MelriZaCommonModule.ControlCache.ContainsKey(winIndex) Then
             Dim cachedCtrl As CtrlWinClass
             Dim potControl As MelriZa.Controllo_tipo_potenziometro
-            For Each cachedCtrl In AppState.ControlCache(winIndex).Values
+            For Each cachedCtrl In MelriZaCommonModule.ControlCache(winIndex).Values
 
                 Select Case cachedCtrl.tipo
 
@@ -1775,11 +1775,11 @@ Partial Module CalibrationTools
                         ' control is fetched from the window, and calibration is loaded when the
                         ' control has a calibration password and a valid calibration type. The
                         ' knob is then bound to its channel.
-                        potControl = AppState.ItemControllers(cachedCtrl.windowindex).GetPotentiometerControl(cachedCtrl.MyKeyInCollection, isLocked)
+                        potControl = MelriZaCommonModule.ItemControllers(cachedCtrl.windowindex).GetPotentiometerControl(cachedCtrl.MyKeyInCollection, isLocked)
 
-                        If AppState.FormStates(winIndex).setCurrentDtb(AppContext.AppContext.Session, AppContext.AppContext.ReadOnlyMode, cachedCtrl.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
-                            CalibrationTableTools.ResolveStoreDescriptor(winIndex, AppState.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cachedCtrl)
-                            If KnobController.HasCalibrationPassword(cachedCtrl) And CalibrationTableTools.HasValidCalibrationType(AppState.FormStates(cachedCtrl.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cachedCtrl) Then
+                        If MelriZaCommonModule.FormStates(winIndex).setCurrentDtb(AppContext.AppContext.Session, AppContext.AppContext.ReadOnlyMode, cachedCtrl.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
+                            CalibrationTableTools.ResolveStoreDescriptor(winIndex, MelriZaCommonModule.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cachedCtrl)
+                            If KnobController.HasCalibrationPassword(cachedCtrl) And CalibrationTableTools.HasValidCalibrationType(MelriZaCommonModule.FormStates(cachedCtrl.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cachedCtrl) Then
                                 CalibrationTableTools.LoadCalibrationFromDatabase(cachedCtrl.windowindex, cachedCtrl.DbMisCompleto_get(), cachedCtrl, potControl)
 
                                 ' The calibration variable is named by factory name on
@@ -1792,7 +1792,7 @@ Partial Module CalibrationTools
                                     variableName = Trim(CStr(cachedCtrl.VarAddressAndSize.VarSource.StaticTableIndex))
                                 End If
 
-                                CalibrationTableTools.ReloadCalibrationControl(False, winIndex, AppState.FormStates(cachedCtrl.windowindex).update_controllo_da_vettore_DbDeviceDiverso, Trim(cachedCtrl.StoreDescriptorName), variableName, 1100, potControl, cachedCtrl)
+                                CalibrationTableTools.ReloadCalibrationControl(False, winIndex, MelriZaCommonModule.FormStates(cachedCtrl.windowindex).update_controllo_da_vettore_DbDeviceDiverso, Trim(cachedCtrl.StoreDescriptorName), variableName, 1100, potControl, cachedCtrl)
                             End If
                             cachedCtrl.CorrectionTypeDaDDBReadOnly = -1
                             KnobController.BindKnobToChannel(cachedCtrl, potControl)
@@ -1802,7 +1802,7 @@ Partial Module CalibrationTools
 
                 End Select
 
-                If progress < AppState.FormStates(winIndex).QuantitaOggettiFinestra Then
+                If progress < MelriZaCommonModule.FormStates(winIndex).QuantitaOggettiFinestra Then
                     progress += 1
                 End If
 
@@ -1817,34 +1817,34 @@ Partial Module CalibrationTools
         End If
         MainWindowModule.ResetProgressValue(MainWindowModule.GetProgressMaximum())
 
-        AppState.ItemControllers(winIndex).SetWindowState(FormWindowState.Normal)
-        AppState.ItemControllers(winIndex).SetDatabaseName(databaseFile)
+        MelriZaCommonModule.ItemControllers(winIndex).SetWindowState(FormWindowState.Normal)
+        MelriZaCommonModule.ItemControllers(winIndex).SetDatabaseName(databaseFile)
 
         ApplyLogoAndRefresh(True)
 
         ' Editing starts disabled. It is enabled only for an empty page or for the reopening case
         ' tested earlier.
-        AppState.FormStates(winIndex).Modifica_Abilitata = False
-        If AppState.FormStates(winIndex).QuantitaOggettiFinestra > 0 Then
+        MelriZaCommonModule.FormStates(winIndex).Modifica_Abilitata = False
+        If MelriZaCommonModule.FormStates(winIndex).QuantitaOggettiFinestra > 0 Then
             RefreshUpdatableState()
         End If
 
-        AppState.FormStates(winIndex).FormWineditorPrimoResize = True
-        AppState.ItemControllers(winIndex).SetStatusText("", False)
+        MelriZaCommonModule.FormStates(winIndex).FormWineditorPrimoResize = True
+        MelriZaCommonModule.ItemControllers(winIndex).SetStatusText("", False)
 
-        AppState.ItemControllers(winIndex).EnableControls()
+        MelriZaCommonModule.ItemControllers(winIndex).EnableControls()
 
-        If AppState.FormStates(winIndex).QuantitaOggettiFinestra = 0 Or (AppState.FormStates(winIndex).stato_ultima_win_aperta And AppState.FormStates(winIndex).ultimo_dtb_aperto = dbPath) Then
-            AppState.FormStates(winIndex).Modifica_Abilitata = True
+        If MelriZaCommonModule.FormStates(winIndex).QuantitaOggettiFinestra = 0 Or (MelriZaCommonModule.FormStates(winIndex).stato_ultima_win_aperta And MelriZaCommonModule.FormStates(winIndex).ultimo_dtb_aperto = dbPath) Then
+            MelriZaCommonModule.FormStates(winIndex).Modifica_Abilitata = True
         End If
 
         ' This is stored after both tests above, which therefore compare against the previous
         ' value.
-        AppState.FormStates(winIndex).ultimo_dtb_aperto = dbPath
+        MelriZaCommonModule.FormStates(winIndex).ultimo_dtb_aperto = dbPath
 
-        If (EditPermissions.CanEdit = False) Or AppState.FormStates(winIndex).Frozen Then
-            If AppState.FormStates(winIndex).Modifica_Abilitata Then
-                AppState.ItemControllers(winIndex).EnableEditing()
+        If (EditPermissions.CanEdit = False) Or MelriZaCommonModule.FormStates(winIndex).Frozen Then
+            If MelriZaCommonModule.FormStates(winIndex).Modifica_Abilitata Then
+                MelriZaCommonModule.ItemControllers(winIndex).EnableEditing()
             End If
         End If
 
@@ -1857,27 +1857,27 @@ Partial Module CalibrationTools
         ' setup, which also clears a flag set earlier by choosing a replacement device.
         If chartMode = 1 Then
 
-            AppState.ItemControllers(winIndex).ScreenHelper.InitializeChart()
+            MelriZaCommonModule.ItemControllers(winIndex).ScreenHelper.InitializeChart()
 
-            AppState.FormStates(winIndex).Multiple_Track = (Not singleTrack) And AppState.ItemControllers(winIndex).ScreenHelper.GetTrackCount() > 1
-            AppState.ItemControllers(winIndex).ScreenHelper.ConfigureTracks(False, AppState.FormStates(winIndex).Multiple_Track)
+            MelriZaCommonModule.FormStates(winIndex).Multiple_Track = (Not singleTrack) And MelriZaCommonModule.ItemControllers(winIndex).ScreenHelper.GetTrackCount() > 1
+            MelriZaCommonModule.ItemControllers(winIndex).ScreenHelper.ConfigureTracks(False, MelriZaCommonModule.FormStates(winIndex).Multiple_Track)
 
-            AppState.FormStates(winIndex).StatoDatiModificati = False
+            MelriZaCommonModule.FormStates(winIndex).StatoDatiModificati = False
 
             ' A legend preference of 0 sets legend mode 0; other values leave the chart's own
             ' setting.
             If legendPreference = 0 Then
-                AppState.ItemControllers(winIndex).ScreenHelper.SetLegendMode(0)
+                MelriZaCommonModule.ItemControllers(winIndex).ScreenHelper.SetLegendMode(0)
             End If
 
-            AppState.ItemControllers(winIndex).ScreenHelper.RefreshChart()
+            MelriZaCommonModule.ItemControllers(winIndex).ScreenHelper.RefreshChart()
 
         End If
 
         ' Window logging starts only when logging is active globally and the page's LogEnable is
         ' set.
         If LogService.IsLoggingActive Then
-            If AppState.FormStates(winIndex).LogEnable Then
+            If MelriZaCommonModule.FormStates(winIndex).LogEnable Then
                 LogService.StartWindowLog()
             End If
         End If
@@ -1887,19 +1887,19 @@ Partial Module CalibrationTools
         If System.IO.Path.GetExtension(dbPath).ToUpper = ".WDB" Then
             efiDb.EFIDtbSave()
         End If
-        Select Case AppState.ItemControllers(winIndex).GetLoadStatus()
+        Select Case MelriZaCommonModule.ItemControllers(winIndex).GetLoadStatus()
             Case LoadStatus.NotLoaded, LoadStatus.Loading
-                AppState.ItemControllers(winIndex).UpdateLayout(False, False)
+                MelriZaCommonModule.ItemControllers(winIndex).UpdateLayout(False, False)
         End Select
 
-        AppState.ItemControllers(winIndex).ApplyWindowBounds(startMaximized, winLeft, winTop, winWidth, winHeight, True)
+        MelriZaCommonModule.ItemControllers(winIndex).ApplyWindowBounds(startMaximized, winLeft, winTop, winWidth, winHeight, True)
 
         AppContext.AppContext.MainForm.pazienza.Visible = False
 
-        AppState.ItemControllers(winIndex).UpdateToolbar(False, True)
-        AppState.ItemControllers(winIndex).SetModified(AppState.FormStates(winIndex).StatoDatiModificati)
+        MelriZaCommonModule.ItemControllers(winIndex).UpdateToolbar(False, True)
+        MelriZaCommonModule.ItemControllers(winIndex).SetModified(MelriZaCommonModule.FormStates(winIndex).StatoDatiModificati)
         ' This flag is set only at the very end, and failure paths never set it.
-        AppState.FormStates(winIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = True
+        MelriZaCommonModule.FormStates(winIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = True
 
         ' The slot index is returned only here; every earlier jump to the exit leaves -1.
         OpenDeviceWindow = winIndex
@@ -1919,7 +1919,7 @@ UscitaDalloAperturaDb:
             xmlData = Nothing
         End If
 
-        AppState.IsDefaultLayout = False
+        MelriZaCommonModule.IsDefaultLayout = False
         AppContext.AppContext.PollingEnabled = wasPolling
         MainWindowModule.IsUpdating = wasUpdating
 

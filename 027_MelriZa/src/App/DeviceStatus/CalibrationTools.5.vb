@@ -31,17 +31,17 @@ Namespace App.DeviceStatus
             ' actually changes.
             Dim OldNomeDb$ = CalibrationSourceGuid
             CalibrationSourceGuid = ""
-            For i% = 0 To CShort(UBound(AppState.FormStates))
-                If AppState.FormStates(i).Loaded Then
+            For i% = 0 To CShort(UBound(MelriZaCommonModule.FormStates))
+                If MelriZaCommonModule.FormStates(i).Loaded Then
                     ' NomeDb holds the last database name checked in this form, trimmed and
                     ' upper-cased. Consecutive controls on the same database skip the file and
                     ' catalog checks, but a name that comes back after a different one is checked
                     ' again.
                     NomeDb = ""
                     If CalibrationSourceGuid = "" Then
-                        If AppState.FormStates(i).Loaded Then
-                            If AppState.ControlCache.ContainsKey(i) Then
-                                For Each Ctrl As CtrlWinClass In AppState.ControlCache(i).Values
+                        If MelriZaCommonModule.FormStates(i).Loaded Then
+                            If MelriZaCommonModule.ControlCache.ContainsKey(i) Then
+                                For Each Ctrl As CtrlWinClass In MelriZaCommonModule.ControlCache(i).Values
                                     If Ctrl.AbilitatoAllaComunicazione Then
                                         If Ctrl.CtrlAggiornabile Then
                                             If Ctrl.DbMisCompleto_get() <> "" Then
@@ -89,11 +89,11 @@ Namespace App.DeviceStatus
             Dim NomeDb$ = ""
             Dim OldNomeDb$ = CalibrationDeviceName
             CalibrationDeviceName = ""
-            For i% = 0 To CShort(UBound(AppState.FormStates))
-                If AppState.FormStates(i).Loaded Then
+            For i% = 0 To CShort(UBound(MelriZaCommonModule.FormStates))
+                If MelriZaCommonModule.FormStates(i).Loaded Then
                     NomeDb = ""
-                    If AppState.ControlCache.ContainsKey(i) Then
-                        For Each Ctrl As CtrlWinClass In AppState.ControlCache(i).Values
+                    If MelriZaCommonModule.ControlCache.ContainsKey(i) Then
+                        For Each Ctrl As CtrlWinClass In MelriZaCommonModule.ControlCache(i).Values
                             If Ctrl.AbilitatoAllaComunicazione Then
                                 If Ctrl.CtrlAggiornabile Then
                                     ' An empty database name equals the initial NomeDb and is
@@ -147,10 +147,10 @@ Namespace App.DeviceStatus
         ''' database scans, it does not check AbilitatoAllaComunicazione.
         ''' </summary>
         Public Function HasUpdatableControls() As Boolean
-            For i% = 0 To UBound(AppState.FormStates)
-                If AppState.FormStates(i).Loaded Then
-                    If AppState.ControlCache.ContainsKey(i) Then
-                        For Each Ctrl As CtrlWinClass In AppState.ControlCache(i).Values
+            For i% = 0 To UBound(MelriZaCommonModule.FormStates)
+                If MelriZaCommonModule.FormStates(i).Loaded Then
+                    If MelriZaCommonModule.ControlCache.ContainsKey(i) Then
+                        For Each Ctrl As CtrlWinClass In MelriZaCommonModule.ControlCache(i).Values
                             If Ctrl.CtrlAggiornabile Then
                                 Select Case Ctrl.tipo
                                     Case UC_type._2INOUTIO, UC_type._2INOUTV0_V10, UC_type._3INOUTV0_V10, UC_type._4INOUT_PH_EC, UC_type._2INOUTI420, UC_type._4INOUTPH_V2, UC_type._BLTROB, UC_type._OPTRH, UC_type._OPTRHTLISC, UC_type._ROBTOUCH_CO2
@@ -173,10 +173,10 @@ Namespace App.DeviceStatus
             Dim tmpSampling As New List(Of Double)
             Dim AddExceptionalSampling As Boolean = False
 
-            For i% = 0 To UBound(AppState.FormStates)
-                If AppState.FormStates(i).Loaded Then
-                    If AppState.ControlCache.ContainsKey(i) Then
-                        For Each Ctrl As CtrlWinClass In AppState.ControlCache(i).Values
+            For i% = 0 To UBound(MelriZaCommonModule.FormStates)
+                If MelriZaCommonModule.FormStates(i).Loaded Then
+                    If MelriZaCommonModule.ControlCache.ContainsKey(i) Then
+                        For Each Ctrl As CtrlWinClass In MelriZaCommonModule.ControlCache(i).Values
                             If Ctrl.CtrlAggiornabile Then
                                 Select Case Ctrl.tipo
                                     Case UC_type._2INOUTIO, UC_type._2INOUTV0_V10, UC_type._3INOUTV0_V10, UC_type._4INOUT_PH_EC, UC_type._2INOUTI420, UC_type._4INOUTPH_V2, UC_type._BLTROB, UC_type._OPTRH, UC_type._OPTRHTLISC, UC_type._ROBTOUCH_CO2
@@ -240,10 +240,10 @@ Namespace App.DeviceStatus
         ''' Forms without a controller are skipped.
         ''' </summary>
         Public Sub NotifyLoadedDevices()
-            For Cont As Short = 0 To UBound(AppState.FormStates)
-                If AppState.FormStates(Cont).Loaded Then
-                    If AppState.ItemControllers(Cont) IsNot Nothing Then
-                        AppState.ItemControllers(Cont).OnDevicesLoaded()
+            For Cont As Short = 0 To UBound(MelriZaCommonModule.FormStates)
+                If MelriZaCommonModule.FormStates(Cont).Loaded Then
+                    If MelriZaCommonModule.ItemControllers(Cont) IsNot Nothing Then
+                        MelriZaCommonModule.ItemControllers(Cont).OnDevicesLoaded()
                     End If
                 End If
             Next
@@ -255,7 +255,7 @@ Namespace App.DeviceStatus
         ''' every other case it is hidden.
         ''' </summary>
         Public Sub UpdateLearnCheckbox()
-            If Not AppState.IsGridVisible Then
+            If Not MelriZaCommonModule.IsGridVisible Then
                 If MainToolbar.CheckLearn.Visible Then MainToolbar.CheckLearn.Visible = False
                 Exit Sub
             End If
@@ -266,7 +266,7 @@ Namespace App.DeviceStatus
             End If
 
             If DeviceCatalog.DtbHaTabellaLearnEEnableLearnPerF5Display(CalibrationDeviceName) Then
-                If AppState.OffsetY = 1 Then
+                If MelriZaCommonModule.OffsetY = 1 Then
                     Dim tmpStato As ULong
                     Dim LogColor As Boolean = False
                     Dim NumStates As ULong = 0
@@ -391,7 +391,7 @@ Namespace App.DeviceStatus
         ''' Mirrors UpdateLearnCheckbox, using the database chosen by SelectEngineDatabase.
         ''' </summary>
         Public Sub UpdateEngineCheckbox()
-            If Not AppState.IsGridVisible Then
+            If Not MelriZaCommonModule.IsGridVisible Then
                 If MainToolbar.Engine.Visible Then MainToolbar.Engine.Visible = False
                 Exit Sub
             End If

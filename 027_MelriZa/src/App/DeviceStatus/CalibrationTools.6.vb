@@ -39,14 +39,14 @@ Partial Module CalibrationTools
         Dim DatabasePath As String
 
         ' The preview image is taken before anything is copied, and both exports receive it.
-        isSavedCompatibile = AppState.ItemControllers(theRTD).TryGetPreviewImage(theIntPic)
+        isSavedCompatibile = MelriZaCommonModule.ItemControllers(theRTD).TryGetPreviewImage(theIntPic)
 
         saveOnSameDatabase = False
-        DBdirectory = Trim(AppState.FormStates(theRTD).Databasepath)
+        DBdirectory = Trim(MelriZaCommonModule.FormStates(theRTD).Databasepath)
 
-        DBfilename = Trim(AppState.FormStates(theRTD).DatabaseName)
+        DBfilename = Trim(MelriZaCommonModule.FormStates(theRTD).DatabaseName)
 
-        DBextension = Trim(AppState.FormStates(theRTD).DatabaseExtension)
+        DBextension = Trim(MelriZaCommonModule.FormStates(theRTD).DatabaseExtension)
 
         DBnameOnForm = DBfilename
 
@@ -75,7 +75,7 @@ Partial Module CalibrationTools
                 newFilename = Trim(UCase(MessageBoxHelper.getFileNameByUser(AppContext.AppContext.DialogOwner,
                                                                             AppContext.AppContext.LanguageCode,
                                                                             AppContext.AppContext.MessageTable,
-                                                                            AppState.OperatorName,
+                                                                            MelriZaCommonModule.OperatorName,
                                                                             listOfAvailableFileTypes.displays,
                                                                             New String() {},
                                                                             DBfilename, "", forceNoReplace, False)))
@@ -92,7 +92,7 @@ Partial Module CalibrationTools
                     Call MessageBoxHelper.MsgBoxEX(AppContext.AppContext.DialogOwner,
                                                    AppContext.AppContext.LanguageCode,
                                                    AppContext.AppContext.MessageTable,
-                                                   AppState.OperatorName,
+                                                   MelriZaCommonModule.OperatorName,
                                                    MsgBoxStyle.OkOnly, 21, New String() {})
                 Else
 
@@ -107,7 +107,7 @@ Partial Module CalibrationTools
                         Call MessageBoxHelper.MsgBoxEX(AppContext.AppContext.DialogOwner,
                                                        AppContext.AppContext.LanguageCode,
                                                        AppContext.AppContext.MessageTable,
-                                                       AppState.OperatorName,
+                                                       MelriZaCommonModule.OperatorName,
                                                        MsgBoxStyle.OkOnly, 17, New String() {})
                     Else
                         Directory.CreateDirectory(newDirectory)
@@ -153,7 +153,7 @@ Partial Module CalibrationTools
                 newFilename = Trim(UCase(MessageBoxHelper.getFileNameByUser(AppContext.AppContext.DialogOwner,
                                                                             AppContext.AppContext.LanguageCode,
                                                                             AppContext.AppContext.MessageTable,
-                                                                            AppState.OperatorName,
+                                                                            MelriZaCommonModule.OperatorName,
                                                                             listOfAvailableFileTypes.fileNameOnly,
                                                                             New String() {},
                                                                             DBfilename, "", forceNoReplace, False)))
@@ -173,7 +173,7 @@ Partial Module CalibrationTools
             msgResult = MessageBoxHelper.MsgBoxEX(AppContext.AppContext.DialogOwner,
                                                   AppContext.AppContext.LanguageCode,
                                                   AppContext.AppContext.MessageTable,
-                                                  AppState.OperatorName,
+                                                  MelriZaCommonModule.OperatorName,
                                                   MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 143, New String() {DBfilename})
 
             If msgResult <> MsgBoxResult.Yes Then
@@ -197,7 +197,7 @@ Partial Module CalibrationTools
                     msgResult1 = MessageBoxHelper.MsgBoxEX(AppContext.AppContext.DialogOwner,
                                                            AppContext.AppContext.LanguageCode,
                                                            AppContext.AppContext.MessageTable,
-                                                           AppState.OperatorName,
+                                                           MelriZaCommonModule.OperatorName,
                                                            MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 25, New String() {" " & newPath})
 
                     'do nothing
@@ -223,7 +223,7 @@ Partial Module CalibrationTools
                     msgResult1 = MessageBoxHelper.MsgBoxEX(AppContext.AppContext.DialogOwner,
                                                            AppContext.AppContext.LanguageCode,
                                                            AppContext.AppContext.MessageTable,
-                                                           AppState.OperatorName,
+                                                           MelriZaCommonModule.OperatorName,
                                                            MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 25,
                                                            New String() {" " & System.IO.Path.GetFileNameWithoutExtension(fileName)})
 
@@ -244,10 +244,10 @@ Partial Module CalibrationTools
 
         ' The progress bar is shown only when the window has objects, and its maximum is the
         ' object count.
-        If (AppState.FormStates(theRTD).QuantitaOggettiFinestra > 0) Then
+        If (MelriZaCommonModule.FormStates(theRTD).QuantitaOggettiFinestra > 0) Then
 
             AppContext.AppContext.MainForm.pazienza.Value = 0
-            AppContext.AppContext.MainForm.pazienza.Maximum = AppState.FormStates(theRTD).QuantitaOggettiFinestra
+            AppContext.AppContext.MainForm.pazienza.Maximum = MelriZaCommonModule.FormStates(theRTD).QuantitaOggettiFinestra
             AppContext.AppContext.MainForm.pazienza.Visible = True
 
         End If
@@ -263,19 +263,19 @@ Partial Module CalibrationTools
         ' The bar is hidden whether or not it was shown.
         AppContext.AppContext.MainForm.pazienza.Visible = False
 
-        AppState.ItemControllers(theRTD).RefreshWindow()
+        MelriZaCommonModule.ItemControllers(theRTD).RefreshWindow()
 
-        AppState.ItemControllers(theRTD).SetReadOnlyMode(False)
+        MelriZaCommonModule.ItemControllers(theRTD).SetReadOnlyMode(False)
 
         ' Saving onto the same database only clears the modified flag. Otherwise, save-as stores
         ' the new name, folder and file.
         If saveOnSameDatabase Then
-            AppState.ItemControllers(theRTD).ResetModifiedFlag()
+            MelriZaCommonModule.ItemControllers(theRTD).ResetModifiedFlag()
         Else
             If (saveAs = True) Then
-                AppState.FormStates(theRTD).DatabaseName = DBfilename
-                AppState.FormStates(theRTD).Databasepath = DBdirectory
-                AppState.ItemControllers(theRTD).SetDatabaseFile(fileName)
+                MelriZaCommonModule.FormStates(theRTD).DatabaseName = DBfilename
+                MelriZaCommonModule.FormStates(theRTD).Databasepath = DBdirectory
+                MelriZaCommonModule.ItemControllers(theRTD).SetDatabaseFile(fileName)
             End If
             UpdateCommandVisibility()
         End If

@@ -58,11 +58,11 @@ Partial Module CalibrationTools
             ' Geometry is saved only in the normal window state, so a minimized or maximized
             ' window keeps the last stored position and size. Pixels are converted to twips: at 96
             ' DPI there are 15 twips per pixel, so a Top of 100 px is stored as "1500".
-            If WindowRegistry.ItemControllers(windowIndex).IsWindowStateNormal() Then
-                d_lm.EFIDtbTableRecordSet("Top") = CStr(WindowRegistry.ItemControllers(windowIndex).GetTop() * AppContext.AppContext.TwipsPerPixelY)
-                d_lm.EFIDtbTableRecordSet("Left") = CStr(WindowRegistry.ItemControllers(windowIndex).GetLeft() * AppContext.AppContext.TwipsPerPixelX)
-                d_lm.EFIDtbTableRecordSet("Width") = CStr(WindowRegistry.ItemControllers(windowIndex).GetWidth() * AppContext.AppContext.TwipsPerPixelX)
-                d_lm.EFIDtbTableRecordSet("Height") = CStr(WindowRegistry.ItemControllers(windowIndex).GetHeight() * AppContext.AppContext.TwipsPerPixelY)
+            If MelriZaCommonModule.ItemControllers(windowIndex).IsWindowStateNormal() Then
+                d_lm.EFIDtbTableRecordSet("Top") = CStr(MelriZaCommonModule.ItemControllers(windowIndex).GetTop() * AppContext.AppContext.TwipsPerPixelY)
+                d_lm.EFIDtbTableRecordSet("Left") = CStr(MelriZaCommonModule.ItemControllers(windowIndex).GetLeft() * AppContext.AppContext.TwipsPerPixelX)
+                d_lm.EFIDtbTableRecordSet("Width") = CStr(MelriZaCommonModule.ItemControllers(windowIndex).GetWidth() * AppContext.AppContext.TwipsPerPixelX)
+                d_lm.EFIDtbTableRecordSet("Height") = CStr(MelriZaCommonModule.ItemControllers(windowIndex).GetHeight() * AppContext.AppContext.TwipsPerPixelY)
             End If
 
             ' WinState is always stored as 0, whatever the current state is. EctDtbVersion is
@@ -71,60 +71,60 @@ Partial Module CalibrationTools
             d_lm.EFIDtbTableRecordSet("EctDtbVersion") = CStr(2)
 
 
-            Select Case WindowRegistry.FormStates(windowIndex).Sottomodalita_comunicazione
+            Select Case MelriZaCommonModule.FormStates(windowIndex).Sottomodalita_comunicazione
                 Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CONFIGURAZIONE, MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
                     'gestione dati associati allo strip chart
                     If d_lm.EFIDtbTableFieldExists("StripChartVisible") Then
                         ' Fields are rewritten only when the value differs, and Val compares them
                         ' as numbers, so a stored "3.0" matching 3 is left as it is.
                         ' StripChartVisible stores the mode value itself, not a flag.
-                        If Val(d_lm.EFIDtbTableRecordSet("StripChartVisible")) <> WindowRegistry.FormStates(windowIndex).Sottomodalita_comunicazione Then d_lm.EFIDtbTableRecordSet("StripChartVisible") = CStr(WindowRegistry.FormStates(windowIndex).Sottomodalita_comunicazione)
+                        If Val(d_lm.EFIDtbTableRecordSet("StripChartVisible")) <> MelriZaCommonModule.FormStates(windowIndex).Sottomodalita_comunicazione Then d_lm.EFIDtbTableRecordSet("StripChartVisible") = CStr(MelriZaCommonModule.FormStates(windowIndex).Sottomodalita_comunicazione)
                     End If
                     ' Track count, interval and legend dock mode are saved only in strip-chart
                     ' mode. In configuration mode the stored values stay as they were.
-                    If WindowRegistry.FormStates(windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then
+                    If MelriZaCommonModule.FormStates(windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then
                         If d_lm.EFIDtbTableFieldExists("StripChartTracks") Then
-                            If Val(d_lm.EFIDtbTableRecordSet("StripChartTracks")) <> WindowRegistry.FormStates(windowIndex).Multiple_Track_Count Then d_lm.EFIDtbTableRecordSet("StripChartTracks") = CStr(WindowRegistry.FormStates(windowIndex).Multiple_Track_Count)
+                            If Val(d_lm.EFIDtbTableRecordSet("StripChartTracks")) <> MelriZaCommonModule.FormStates(windowIndex).Multiple_Track_Count Then d_lm.EFIDtbTableRecordSet("StripChartTracks") = CStr(MelriZaCommonModule.FormStates(windowIndex).Multiple_Track_Count)
                         End If
                         If d_lm.EFIDtbTableFieldExists("StripChartInterval") Then
-                            If Val(d_lm.EFIDtbTableRecordSet("StripChartInterval")) <> WindowRegistry.FormStates(windowIndex).ChartSecondInterval Then d_lm.EFIDtbTableRecordSet("StripChartInterval") = CStr(WindowRegistry.FormStates(windowIndex).ChartSecondInterval)
+                            If Val(d_lm.EFIDtbTableRecordSet("StripChartInterval")) <> MelriZaCommonModule.FormStates(windowIndex).ChartSecondInterval Then d_lm.EFIDtbTableRecordSet("StripChartInterval") = CStr(MelriZaCommonModule.FormStates(windowIndex).ChartSecondInterval)
                         End If
                         If d_lm.EFIDtbTableFieldExists("StripChartLegendDockMode") Then
-                            If Val(d_lm.EFIDtbTableRecordSet("StripChartLegendDockMode")) <> WindowRegistry.FormStates(windowIndex).ChartLegendDockMode Then d_lm.EFIDtbTableRecordSet("StripChartLegendDockMode") = CStr(WindowRegistry.FormStates(windowIndex).ChartLegendDockMode)
+                            If Val(d_lm.EFIDtbTableRecordSet("StripChartLegendDockMode")) <> MelriZaCommonModule.FormStates(windowIndex).ChartLegendDockMode Then d_lm.EFIDtbTableRecordSet("StripChartLegendDockMode") = CStr(MelriZaCommonModule.FormStates(windowIndex).ChartLegendDockMode)
                         End If
                     End If
 
                     ' These strip-chart fields are written only if the database already has them;
                     ' unlike SmoothingLevel below, they are never added.
                     If d_lm.EFIDtbTableFieldExists("StripChartSmoothingLevel") Then
-                        If Val(d_lm.EFIDtbTableRecordSet("StripChartSmoothingLevel")) <> WindowRegistry.FormStates(windowIndex).SmoothingLevel Then d_lm.EFIDtbTableRecordSet("StripChartSmoothingLevel") = CStr(WindowRegistry.FormStates(windowIndex).SmoothingLevel)
+                        If Val(d_lm.EFIDtbTableRecordSet("StripChartSmoothingLevel")) <> MelriZaCommonModule.FormStates(windowIndex).SmoothingLevel Then d_lm.EFIDtbTableRecordSet("StripChartSmoothingLevel") = CStr(MelriZaCommonModule.FormStates(windowIndex).SmoothingLevel)
                     End If
 
                 Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE
 
                     If d_lm.EFIDtbTableFieldExists("Device") Then
-                        If d_lm.EFIDtbTableRecordSet("Device") <> WindowRegistry.FormStates(windowIndex).Base.DeviceShortName_base Then d_lm.EFIDtbTableRecordSet("Device") = WindowRegistry.FormStates(windowIndex).Base.DeviceShortName_base
+                        If d_lm.EFIDtbTableRecordSet("Device") <> MelriZaCommonModule.FormStates(windowIndex).Base.DeviceShortName_base Then d_lm.EFIDtbTableRecordSet("Device") = MelriZaCommonModule.FormStates(windowIndex).Base.DeviceShortName_base
                     End If
                     If d_lm.EFIDtbTableFieldExists("Descriptor") Then
-                        If d_lm.EFIDtbTableRecordSet("Descriptor") <> WindowRegistry.FormStates(windowIndex).Base.Descriptor Then d_lm.EFIDtbTableRecordSet("Descriptor") = WindowRegistry.FormStates(windowIndex).Base.Descriptor
+                        If d_lm.EFIDtbTableRecordSet("Descriptor") <> MelriZaCommonModule.FormStates(windowIndex).Base.Descriptor Then d_lm.EFIDtbTableRecordSet("Descriptor") = MelriZaCommonModule.FormStates(windowIndex).Base.Descriptor
                     End If
                     If d_lm.EFIDtbTableFieldExists("List") Then
-                        If Val(d_lm.EFIDtbTableRecordSet("List")) <> WindowRegistry.FormStates(windowIndex).CalibrationListType Then d_lm.EFIDtbTableRecordSet("List") = CStr(WindowRegistry.FormStates(windowIndex).CalibrationListType)
+                        If Val(d_lm.EFIDtbTableRecordSet("List")) <> MelriZaCommonModule.FormStates(windowIndex).CalibrationListType Then d_lm.EFIDtbTableRecordSet("List") = CStr(MelriZaCommonModule.FormStates(windowIndex).CalibrationListType)
                     End If
                     If d_lm.EFIDtbTableFieldExists("CalibrationNumber") Then
                         ' The index is stored 0-based: Calibration1BasedIndex 3 is stored as "2".
-                        If Val(d_lm.EFIDtbTableRecordSet("CalibrationNumber")) <> WindowRegistry.FormStates(windowIndex).Base.Calibration1BasedIndex - 1 Then d_lm.EFIDtbTableRecordSet("CalibrationNumber") = CStr(WindowRegistry.FormStates(windowIndex).Base.Calibration1BasedIndex - 1)
+                        If Val(d_lm.EFIDtbTableRecordSet("CalibrationNumber")) <> MelriZaCommonModule.FormStates(windowIndex).Base.Calibration1BasedIndex - 1 Then d_lm.EFIDtbTableRecordSet("CalibrationNumber") = CStr(MelriZaCommonModule.FormStates(windowIndex).Base.Calibration1BasedIndex - 1)
                     End If
                     If d_lm.EFIDtbTableFieldExists("Category") Then
-                        If Val(d_lm.EFIDtbTableRecordSet("Category")) <> WindowRegistry.FormStates(windowIndex).Base.DescriptorCategory Then d_lm.EFIDtbTableRecordSet("Category") = CStr(WindowRegistry.FormStates(windowIndex).Base.DescriptorCategory)
+                        If Val(d_lm.EFIDtbTableRecordSet("Category")) <> MelriZaCommonModule.FormStates(windowIndex).Base.DescriptorCategory Then d_lm.EFIDtbTableRecordSet("Category") = CStr(MelriZaCommonModule.FormStates(windowIndex).Base.DescriptorCategory)
                     End If
                     ' Older databases lack SmoothingLevel, so it is added and then set straight
                     ' away.
                     If Not d_lm.EFIDtbTableFieldExists("SmoothingLevel") Then
                         d_lm.EFIDtbTableAddField("SmoothingLevel", 3, 0)
-                        d_lm.EFIDtbTableRecordSet("SmoothingLevel") = CStr(WindowRegistry.FormStates(windowIndex).SmoothingLevel)
+                        d_lm.EFIDtbTableRecordSet("SmoothingLevel") = CStr(MelriZaCommonModule.FormStates(windowIndex).SmoothingLevel)
                     Else
-                        If Val(d_lm.EFIDtbTableRecordSet("SmoothingLevel")) <> WindowRegistry.FormStates(windowIndex).SmoothingLevel Then d_lm.EFIDtbTableRecordSet("SmoothingLevel") = CStr(WindowRegistry.FormStates(windowIndex).SmoothingLevel)
+                        If Val(d_lm.EFIDtbTableRecordSet("SmoothingLevel")) <> MelriZaCommonModule.FormStates(windowIndex).SmoothingLevel Then d_lm.EFIDtbTableRecordSet("SmoothingLevel") = CStr(MelriZaCommonModule.FormStates(windowIndex).SmoothingLevel)
                     End If
             End Select
 
@@ -132,14 +132,14 @@ Partial Module CalibrationTools
             ' CInt(True) is -1 in VB, so Loggable is stored as "-1" or "0". The comparison is
             ' between strings, so a stored "1" counts as a change and clears loggingUnchanged.
             If Not d_lm.EFIDtbTableFieldExists("Loggable") Then d_lm.EFIDtbTableAddField("Loggable", 1, 0)
-            If d_lm.EFIDtbTableRecordSet("Loggable") <> Trim(Str(CInt(WindowRegistry.FormStates(windowIndex).LogEnable))) Then
-                d_lm.EFIDtbTableRecordSet("Loggable") = Trim(Str(CInt(WindowRegistry.FormStates(windowIndex).LogEnable)))
+            If d_lm.EFIDtbTableRecordSet("Loggable") <> Trim(Str(CInt(MelriZaCommonModule.FormStates(windowIndex).LogEnable))) Then
+                d_lm.EFIDtbTableRecordSet("Loggable") = Trim(Str(CInt(MelriZaCommonModule.FormStates(windowIndex).LogEnable)))
                 loggingUnchanged = False
             End If
 
             ' The per-control table depends on the mode. Strip-chart and configuration windows use
             ' WinCfg; calibration windows use CalibrationItems.
-            Select Case WindowRegistry.FormStates(windowIndex).Sottomodalita_comunicazione
+            Select Case MelriZaCommonModule.FormStates(windowIndex).Sottomodalita_comunicazione
                 Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CONFIGURAZIONE, MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
                     Dim gp_b As Boolean = False
                     d_lm.EFIDtbSetActiveTable("WinCfg", 0, gp_b)
@@ -158,15 +158,15 @@ Partial Module CalibrationTools
             ' Values with the same CtrlAggiornabile filter, so the counts and order match as long
             ' as the dictionary is not changed in between.
             numut = 0
-            If WindowRegistry.ControlCache.ContainsKey(windowIndex) Then
-                For Each ctrl As TalvaLor.CtrlWinClass In WindowRegistry.ControlCache(windowIndex).Values
+            If MelriZaCommonModule.ControlCache.ContainsKey(windowIndex) Then
+                For Each ctrl As TalvaLor.CtrlWinClass In MelriZaCommonModule.ControlCache(windowIndex).Values
                     If ctrl.CtrlAggiornabile Then numut += 1
                 Next
             End If
 
             ' With no updatable controls no record is added and the item table stays empty.
             If numut > 0 Then d_lm.EFIDtbTableAddRecord(numut)
-            Select Case WindowRegistry.FormStates(windowIndex).Sottomodalita_comunicazione
+            Select Case MelriZaCommonModule.FormStates(windowIndex).Sottomodalita_comunicazione
                 Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CONFIGURAZIONE, MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
 
                     ' Columns that older templates lack are added before any record value is
@@ -250,8 +250,8 @@ Partial Module CalibrationTools
 
                     attuale = 0
 
-                    If WindowRegistry.ControlCache.ContainsKey(windowIndex) Then
-                        For Each ctrl As TalvaLor.CtrlWinClass In WindowRegistry.ControlCache(windowIndex).Values
+                    If MelriZaCommonModule.ControlCache.ContainsKey(windowIndex) Then
+                        For Each ctrl As TalvaLor.CtrlWinClass In MelriZaCommonModule.ControlCache(windowIndex).Values
                             If ctrl.CtrlAggiornabile Then
                                 attuale += 1
 
@@ -473,7 +473,7 @@ Partial Module CalibrationTools
                                         ' EsponenteBase2NByteMemDumpRiga, and ControlGaugeType
                                         ' holds the slider orientation. Whatever reads these
                                         ' databases must use the same mapping.
-                                        d_lm.EFIDtbTableRecordSet("ControlMax") = CStr(ctrl.VarAddressAndSize.VarSource.FullAddressProperty(WindowRegistry.IsGridVisible).ReadOnlyAddressValue())
+                                        d_lm.EFIDtbTableRecordSet("ControlMax") = CStr(ctrl.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue())
                                         ' ControlStep is 0 for types 2, 4, 5 and 6. For types 11
                                         ' and 13 it is 2 when the conversion is signed, otherwise
                                         ' it follows the conversion type.
@@ -503,8 +503,8 @@ Partial Module CalibrationTools
 
                                         d_lm.EFIDtbTableRecordSet("ControlWarning") = NUM_to_STRINGA_decimali_significativi(ctrl.EsponenteBase2NByteMemDumpRiga, 10S)
 
-                                        d_lm.EFIDtbTableRecordSet("ControlMin") = CStr(ctrl.VarAddressAndSize.VarSource.CustomSize(WindowRegistry.IsGridVisible))
-                                        d_lm.EFIDtbTableRecordSet("ControlAlarm") = CStr(ctrl.VarAddressAndSize.VarSource.CustomSize(WindowRegistry.IsGridVisible))
+                                        d_lm.EFIDtbTableRecordSet("ControlMin") = CStr(ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible))
+                                        d_lm.EFIDtbTableRecordSet("ControlAlarm") = CStr(ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible))
                                         d_lm.EFIDtbTableRecordSet("ControlGaugeType") = CStr(ctrl.PotSliderOrientation)
 
                                         d_lm.EFIDtbTableRecordSet("ControlPosTxt1") = CStr(ctrl.CustomTitlePosition)
@@ -576,8 +576,8 @@ Partial Module CalibrationTools
 
 
                     attuale = 0
-                    If WindowRegistry.ControlCache.ContainsKey(windowIndex) Then
-                        For Each ctrl As TalvaLor.CtrlWinClass In WindowRegistry.ControlCache(windowIndex).Values
+                    If MelriZaCommonModule.ControlCache.ContainsKey(windowIndex) Then
+                        For Each ctrl As TalvaLor.CtrlWinClass In MelriZaCommonModule.ControlCache(windowIndex).Values
                             If ctrl.CtrlAggiornabile Then
                                 attuale += 1
 
@@ -588,7 +588,7 @@ Partial Module CalibrationTools
                                 ' follows the loop order.
                                 d_lm.EFIDtbTableRecordSet("Name") = ctrl.VarAddressAndSize.VarSource.FactoryName
                                 d_lm.EFIDtbTableRecordSet("Offset") = NUM_to_STRINGA_decimali_significativi(ctrl.VarAddressAndSize.VarSource.CalibrationOffset, 10S)
-                                d_lm.EFIDtbTableRecordSet("Size") = NUM_to_STRINGA_decimali_significativi(ctrl.VarAddressAndSize.VarSource.VariableDesignedSize(WindowRegistry.IsGridVisible), 10S)
+                                d_lm.EFIDtbTableRecordSet("Size") = NUM_to_STRINGA_decimali_significativi(ctrl.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible), 10S)
                                 d_lm.EFIDtbTableRecordSet("MinimumSamplingInterval") = NUM_to_STRINGA_decimali_significativi(ctrl.MinimumSamplingIntervalInSeconds, 10S)
                                 d_lm.EFIDtbTableRecordSet("SamplingType") = NUM_to_STRINGA_decimali_significativi(ctrl.SamplingType, 10S)
 

@@ -63,12 +63,12 @@ Partial Module CalibrationTools
         Cursor.Current = Windows.Forms.Cursors.WaitCursor
 
         ' azzeramento puntatori strutture comunicazione mappe vettoriali
-        For j As Integer = 0 To UBound(AppState.FormStates)
+        For j As Integer = 0 To UBound(MelriZaCommonModule.FormStates)
 
-            If AppState.FormStates(j).Loaded Then
+            If MelriZaCommonModule.FormStates(j).Loaded Then
 
                 Dim corrDBNonEncrypted As String
-                corrDBNonEncrypted = AppState.FormStates(j).update_controllo_da_vettore_DbDeviceDiverso.FullPathDatabaseName
+                corrDBNonEncrypted = MelriZaCommonModule.FormStates(j).update_controllo_da_vettore_DbDeviceDiverso.FullPathDatabaseName
 
                 ' Only loaded windows with a database path are reloaded. The path is resolved to
                 ' names before the reset and setCurrentDtb calls that follow.
@@ -78,18 +78,18 @@ Partial Module CalibrationTools
                     Dim deviceNameBaseLocal As String = ""
                     Dim deviceDescriptionLocal As String = ""
 
-                    AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(UCase(AppState.FormStates(j).update_controllo_da_vettore_DbDeviceDiverso.FullPathDatabaseName), deviceNameLocal, deviceNameBaseLocal, deviceDescriptionLocal)
+                    AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(UCase(MelriZaCommonModule.FormStates(j).update_controllo_da_vettore_DbDeviceDiverso.FullPathDatabaseName), deviceNameLocal, deviceNameBaseLocal, deviceDescriptionLocal)
 
-                    AppState.FormStates(j).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
+                    MelriZaCommonModule.FormStates(j).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
 
                     ' The current database is set by base name, and the device XML is read into
                     ' this window's Dataset.
-                    AppState.FormStates(j).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, deviceNameBaseLocal, AppContext.AppContext.DeviceCatalog)
+                    MelriZaCommonModule.FormStates(j).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, deviceNameBaseLocal, AppContext.AppContext.DeviceCatalog)
 
                     AppContext.AppContext.DeviceCatalog.MyReadXML_device_MACRO(AppContext.AppContext.MainForm,
                                                        AppContext.AppContext.RemoteDeviceManager,
                                                        AppContext.AppContext.DeviceAlterMode,
-                                                       AppState.FormStates(j).update_controllo_da_vettore_DbDeviceDiverso.Dataset,
+                                                       MelriZaCommonModule.FormStates(j).update_controllo_da_vettore_DbDeviceDiverso.Dataset,
                                                        deviceNameBaseLocal,
                                                        readOk,
                                                        0,
@@ -110,7 +110,7 @@ Partial Module CalibrationTools
 
         ' Every updatable cached control with a database name gets its names re-resolved through
         ' the reloaded catalog. No Loaded check is made here.
-        For Each dicImap As Dictionary(Of Integer, CtrlWinClass) In AppState.ControlCache.Values
+        For Each dicImap As Dictionary(Of Integer, CtrlWinClass) In MelriZaCommonModule.ControlCache.Values
             For Each CtrImap As CtrlWinClass In dicImap.Values
 
                 If CtrImap.CtrlAggiornabile Then
@@ -137,34 +137,34 @@ Partial Module CalibrationTools
         ' window.
         PrecDbMisBasePuro = ""
 
-        For j As Integer = 0 To UBound(AppState.FormStates)
+        For j As Integer = 0 To UBound(MelriZaCommonModule.FormStates)
 
             Dim PrecDbMisCompleto_Scorre As String = ""
 
-            If AppState.FormStates(j).Loaded Then
+            If MelriZaCommonModule.FormStates(j).Loaded Then
 
                 ' Windows without objects are skipped entirely, including ApplyChangesToSelection.
-                If AppState.FormStates(j).QuantitaOggettiFinestra > 0 Then
+                If MelriZaCommonModule.FormStates(j).QuantitaOggettiFinestra > 0 Then
 
                     ' Modes other than calibration, 0 and 1 get only ApplyChangesToSelection
                     ' below.
-                    Select Case AppState.FormStates(j).Sottomodalita_comunicazione
+                    Select Case MelriZaCommonModule.FormStates(j).Sottomodalita_comunicazione
 
                         Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE
 
                             ' New String on a Nothing array gives "", so a missing GUID counts as
                             ' no pending passage. The passage is sent before Initialize; reversing
                             ' the two would send the re-initialised data.
-                            If New String(AppState.FormStates(j).CalibrazionePassaggio.ECTObjectGUID).Trim() <> "" Then
-                                CalibrationMessaging.CalibrationNotifier.SendCalibrationDataToMainMenu(AppState.FormStates(j).CalibrazionePassaggio, 1150, Nothing)
-                                AppState.FormStates(j).CalibrazionePassaggio.Initialize()
+                            If New String(MelriZaCommonModule.FormStates(j).CalibrazionePassaggio.ECTObjectGUID).Trim() <> "" Then
+                                CalibrationMessaging.CalibrationNotifier.SendCalibrationDataToMainMenu(MelriZaCommonModule.FormStates(j).CalibrazionePassaggio, 1150, Nothing)
+                                MelriZaCommonModule.FormStates(j).CalibrazionePassaggio.Initialize()
                             End If
 
                             Dim ReLoadCalibrationA As Boolean
                             ReLoadCalibrationA = True
                             ' This is marked not ok before the description and parameters are
                             ' reloaded.
-                            AppState.FormStates(j).Base.DeviceParametersOk = False
+                            MelriZaCommonModule.FormStates(j).Base.DeviceParametersOk = False
                             ApplicationRuntime.PollingModule.LoadDeviceDescription(j)
                             ApplicationRuntime.PollingModule.LoadDeviceParameters(j, AppContext.AppContext.GetDeviceName(j))
 
@@ -174,18 +174,18 @@ Partial Module CalibrationTools
                             ' when there are any. On failure they are shown as message 52 for list
                             ' type 104, 53 for 105 or 54 otherwise, even when the list is empty.
                             ' The window is then closed.
-                            If AppState.ItemControllers(j).LoadCalibrationControls(stringa_segnalazioni_da_chk_frm_generic) Then
-                                If AppState.ControlCache.ContainsKey(j) Then
-                                    For Each ctr1 As CtrlWinClass In AppState.ControlCache(j).Values
+                            If MelriZaCommonModule.ItemControllers(j).LoadCalibrationControls(stringa_segnalazioni_da_chk_frm_generic) Then
+                                If MelriZaCommonModule.ControlCache.ContainsKey(j) Then
+                                    For Each ctr1 As CtrlWinClass In MelriZaCommonModule.ControlCache(j).Values
                                         If ctr1.CtrlAggiornabile Then
                                             Select Case ctr1.tipo
                                                 Case 104, 105
                                                     ' Both calibration cases bind through the control's
                                                     ' own windowindex, not through j.
-                                                    AppState.ItemControllers(ctr1.windowindex).BindControlVariable(True, ctr1, -1, False, True, True)
+                                                    MelriZaCommonModule.ItemControllers(ctr1.windowindex).BindControlVariable(True, ctr1, -1, False, True, True)
                                                     Dim stabilita As Boolean
                                                     Dim collezioneDati As Controllo_tipo_CalibrationArray
-                                                    collezioneDati = AppState.ItemControllers(ctr1.windowindex).GetCalibrationArray(ctr1.MyKeyInCollection, calibrationArrayFound)
+                                                    collezioneDati = MelriZaCommonModule.ItemControllers(ctr1.windowindex).GetCalibrationArray(ctr1.MyKeyInCollection, calibrationArrayFound)
                                                     If calibrationArrayFound Then
 
                                                         Dim stringa As String
@@ -219,7 +219,7 @@ Partial Module CalibrationTools
                                                     ctr1.LarghezzaTesto2 = 0
                                                     ctr1.LarghezzaTestoV = 0
 
-                                                    AppState.ItemControllers(ctr1.windowindex).BindControlVariable(True, ctr1, -1, False, True, True)
+                                                    MelriZaCommonModule.ItemControllers(ctr1.windowindex).BindControlVariable(True, ctr1, -1, False, True, True)
 
                                                     ctr1.SettaLetturaContinua()
                                                     ctr1.RisultatoUltimaLettura = False
@@ -234,20 +234,20 @@ Partial Module CalibrationTools
                                     stringa_da_visualizzare_chk_frm_generic = String.Join(vbCrLf, stringa_segnalazioni_da_chk_frm_generic.ToArray)
                                     Dim myArgs_check_Trend(0) As String
                                     myArgs_check_Trend(0) = stringa_da_visualizzare_chk_frm_generic
-                                    DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageTexts, AppContext.AppContext.MessageTitles, AppState.OperatorName, MsgBoxStyle.OkOnly, 51, myArgs_check_Trend)
+                                    DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageTexts, AppContext.AppContext.MessageTitles, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 51, myArgs_check_Trend)
                                 End If
 
                                 RefreshWindowControls(j)
 
                                 ' Calibration windows read all controls only while the grid is
                                 ' visible; windows in mode 0 or 1 read them unconditionally.
-                                If AppState.IsGridVisible Then
-                                    AppState.ItemControllers(j).ReadAllControls("", False)
+                                If MelriZaCommonModule.IsGridVisible Then
+                                    MelriZaCommonModule.ItemControllers(j).ReadAllControls("", False)
                                 End If
-                                AppState.ItemControllers(j).DeselectAll()
+                                MelriZaCommonModule.ItemControllers(j).DeselectAll()
                                 FormManagement.FormController.ActiveControl = Nothing
-                                AppState.ItemControllers(j).PendingItems.Clear()
-                                AppState.ItemControllers(j).RefreshSelection(3, False)
+                                MelriZaCommonModule.ItemControllers(j).PendingItems.Clear()
+                                MelriZaCommonModule.ItemControllers(j).RefreshSelection(3, False)
 
                             Else
 
@@ -255,18 +255,18 @@ Partial Module CalibrationTools
                                 stringa_da_visualizzare_chk_frm_generic = String.Join(vbCrLf, stringa_segnalazioni_da_chk_frm_generic.ToArray)
                                 Dim myArgs_check_Trend(0) As String
                                 myArgs_check_Trend(0) = stringa_da_visualizzare_chk_frm_generic
-                                Select Case AppState.FormStates(j).CalibrationListType
+                                Select Case MelriZaCommonModule.FormStates(j).CalibrationListType
 
                                     Case 104
-                                        DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageTexts, AppContext.AppContext.MessageTitles, AppState.OperatorName, MsgBoxStyle.OkOnly, 52, myArgs_check_Trend)
+                                        DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageTexts, AppContext.AppContext.MessageTitles, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 52, myArgs_check_Trend)
                                     Case 105
-                                        DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageTexts, AppContext.AppContext.MessageTitles, AppState.OperatorName, MsgBoxStyle.OkOnly, 53, myArgs_check_Trend)
+                                        DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageTexts, AppContext.AppContext.MessageTitles, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 53, myArgs_check_Trend)
                                     Case Else
-                                        DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageTexts, AppContext.AppContext.MessageTitles, AppState.OperatorName, MsgBoxStyle.OkOnly, 54, myArgs_check_Trend)
+                                        DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageTexts, AppContext.AppContext.MessageTitles, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 54, myArgs_check_Trend)
                                 End Select
 
 
-                                AppState.ItemControllers(j).CloseWindow()
+                                MelriZaCommonModule.ItemControllers(j).CloseWindow()
                                 ReLoadCalibrationA = False
 
                             End If
@@ -281,7 +281,7 @@ Partial Module CalibrationTools
 
                                 BuildCalibrationEntry(j)
 
-                                AppState.ItemControllers(j).ReloadCalibrationLayout()
+                                MelriZaCommonModule.ItemControllers(j).ReloadCalibrationLayout()
 
                             End If
 
@@ -293,9 +293,9 @@ Partial Module CalibrationTools
                             Dim dvw As DataView = Nothing
                             Dim dvwRef As DataView = Nothing
 
-                            If AppState.ControlCache.ContainsKey(j) Then
+                            If MelriZaCommonModule.ControlCache.ContainsKey(j) Then
 
-                                For Each ctr As CtrlWinClass In AppState.ControlCache(j).Values
+                                For Each ctr As CtrlWinClass In MelriZaCommonModule.ControlCache(j).Values
 
                                     Dim ColQualeSegnoOestPartePruneOpposti_validated As Boolean
 
@@ -323,7 +323,7 @@ Partial Module CalibrationTools
                                                     ' further down only for a single matching row.
                                                     If ctr.tipo = 6 Then
                                                         Dim myStruct As Controllo_tipo_potenziometro
-                                                        myStruct = AppState.ItemControllers(ctr.windowindex).FindPotentiometer(ctr.MyKeyInCollection, ControlloTrovato)
+                                                        myStruct = MelriZaCommonModule.ItemControllers(ctr.windowindex).FindPotentiometer(ctr.MyKeyInCollection, ControlloTrovato)
                                                         If ControlloTrovato Then
                                                             myStruct.Inizializza()
                                                             myStruct.tabellaCollegatacaricataCorrettamente = False
@@ -356,20 +356,20 @@ Partial Module CalibrationTools
                                                             End If
 
 
-                                                            If AppState.FormStates(ctr.windowindex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, ctr.DbMisCompleto_get, AppContext.AppContext.DeviceCatalog) Then
+                                                            If MelriZaCommonModule.FormStates(ctr.windowindex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, ctr.DbMisCompleto_get, AppContext.AppContext.DeviceCatalog) Then
                                                                 AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(PrecDbMisBasePuro).SourceName = ""
-                                                                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, AppState.IsGridVisible, False, True, True, AppState.FormStates(ctr.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppState.FormStates(ctr.windowindex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, ctr.DbMisCompleto_get, PrecDbMisBasePuro)
+                                                                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, False, True, True, MelriZaCommonModule.FormStates(ctr.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(ctr.windowindex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, ctr.DbMisCompleto_get, PrecDbMisBasePuro)
                                                                 ' ElfOriented is read after the properties load and
                                                                 ' picks the lookup key. ELF devices match on
                                                                 ' FactoryName and also require Validated = True;
                                                                 ' other devices match on TabAdr.
                                                                 ElfOrPrg = (AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(ctr.DbMisBasePuro_get)).ElfOriented
-                                                                dtbMaster = AppState.FormStates(ctr.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels")
+                                                                dtbMaster = MelriZaCommonModule.FormStates(ctr.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels")
                                                                 Dim myEncryptString As String
                                                                 myEncryptString = ""
                                                                 ' For encrypted devices both views keep only rows
                                                                 ' with Open = True.
-                                                                If AppState.FormStates(ctr.windowindex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted Then
+                                                                If MelriZaCommonModule.FormStates(ctr.windowindex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted Then
                                                                     myEncryptString = " AND (Open = True)"
                                                                 End If
                                                                 ' The optional columns are probed once per database
@@ -420,7 +420,7 @@ Partial Module CalibrationTools
                                                         ' rest keep their Dtb fields and go straight to the
                                                         ' address recalculation and binding below.
                                                         If (ElfOrPrg And ctr.VarAddressAndSize.VarSource.Type = AddressType.ELF_fixedAddress) Or (Not ElfOrPrg And ctr.VarAddressAndSize.VarSource.Type = AddressType.PRG_fixedAddress) Then
-                                                            With AppState.FormStates(ctr.windowindex).update_controllo_da_vettore_DbDeviceDiverso
+                                                            With MelriZaCommonModule.FormStates(ctr.windowindex).update_controllo_da_vettore_DbDeviceDiverso
 
                                                                 Dim dvwSorted() As DataRowView
 
@@ -484,13 +484,13 @@ Partial Module CalibrationTools
                                                                     ctr.DtbNByte = dvwSorted(0).Item("NByte")
                                                                     If (AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(ctr.DbMisBasePuro_get)).ElfOriented Then
                                                                         ctr.VarAddressAndSize.VarSource.Type = AddressType.ELF_fixedAddress
-                                                                        ctr.VarAddressAndSize.VarSource.VariableDesignedSize(AppState.IsGridVisible) = ctr.DtbNByte
+                                                                        ctr.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible) = ctr.DtbNByte
                                                                     End If
                                                                     ctr.DtbFormat = dvwSorted(0).Item("Format")
                                                                     ctr.DtbAuxiliaryText = dvwSorted(0).Item("Unit")
 
                                                                     Dim ds As New ScaleConverter(0.0, 0.0, 0.0, 0.0, 1.0, 0.0, 1, 0, 0, 0, 0)
-                                                                    EvneZa.GetScalingParameters(dvwSorted(0), AppState.FormStates(ctr.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationScalings"), "Channel_ScalingID", ds)
+                                                                    EvneZa.GetScalingParameters(dvwSorted(0), MelriZaCommonModule.FormStates(ctr.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationScalings"), "Channel_ScalingID", ds)
 
                                                                     ctr.DtbScaling = ds.Clone
 
@@ -533,7 +533,7 @@ Partial Module CalibrationTools
 
                                                                         Case 6
                                                                             If (AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(ctr.DbMisBasePuro_get)).ElfOriented Then
-                                                                                ctr.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible) = ctr.DtbNByte
+                                                                                ctr.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = ctr.DtbNByte
                                                                             End If
 
                                                                             ' Units are compared after Trim and UCase, so "mV "
@@ -547,7 +547,7 @@ Partial Module CalibrationTools
                                                                         Case Else
 
                                                                             If (AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(ctr.DbMisBasePuro_get)).ElfOriented Then
-                                                                                ctr.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible) = ctr.DtbNByte
+                                                                                ctr.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = ctr.DtbNByte
                                                                             End If
                                                                             ' Other types compare only scaling, unit and
                                                                             ' signedness, so a differing default value does not
@@ -559,7 +559,7 @@ Partial Module CalibrationTools
                                                                     End Select
 
                                                                     If ctr.tipo = 6 Then
-                                                                        PotentiometerCalibration.CalibrationTableTools.ResolveStoreDescriptor(ctr.windowindex, AppState.FormStates(ctr.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, ctr)
+                                                                        PotentiometerCalibration.CalibrationTableTools.ResolveStoreDescriptor(ctr.windowindex, MelriZaCommonModule.FormStates(ctr.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, ctr)
                                                                     End If
 
                                                                 Else
@@ -589,7 +589,7 @@ Partial Module CalibrationTools
                                                                         ctr.DtbDescription(1) = dvwSorted(0).Item("DescL" & Trim(Str(1)))
 
                                                                         Dim ds As New ScaleConverter(0.0, 0.0, 0.0, 0.0, 1.0, 0.0, 1, 0, 0, 0, 0)
-                                                                        EvneZa.GetScalingParameters(dvwSorted(0), AppState.FormStates(ctr.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationScalings"), "Channel_ScalingID", ds)
+                                                                        EvneZa.GetScalingParameters(dvwSorted(0), MelriZaCommonModule.FormStates(ctr.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationScalings"), "Channel_ScalingID", ds)
                                                                         ctr.DtbScaling = ds.Clone
                                                                         If ColCanaliNonSonoTUTTe1_minGraph Then
                                                                             If Not IsDBNull(dvwSorted(0).Item("MinGraph")) Then
@@ -617,7 +617,7 @@ Partial Module CalibrationTools
                                                                         ctr.DtbNByte = dvwSorted(0).Item("NByte")
                                                                         If (AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(ctr.DbMisBasePuro_get)).ElfOriented Then
                                                                             ctr.VarAddressAndSize.VarSource.Type = AddressType.ELF_fixedAddress
-                                                                            ctr.VarAddressAndSize.VarSource.VariableDesignedSize(AppState.IsGridVisible) = ctr.DtbNByte
+                                                                            ctr.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible) = ctr.DtbNByte
                                                                         End If
                                                                         Select Case ctr.tipo
                                                                             Case 11, 13
@@ -625,7 +625,7 @@ Partial Module CalibrationTools
                                                                             Case Else
 
                                                                                 If (AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(ctr.DbMisBasePuro_get)).ElfOriented Then
-                                                                                    ctr.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible) = ctr.DtbNByte
+                                                                                    ctr.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = ctr.DtbNByte
                                                                                 End If
 
                                                                         End Select
@@ -643,9 +643,9 @@ Partial Module CalibrationTools
                                                         ' This runs for every control with a database name,
                                                         ' whether or not the table lookup above ran, and
                                                         ' always before the control is bound.
-                                                        ctr.VarAddressAndSize.RicalcolaIndirizzoASize(AppContext.AppContext.CommChannels(0).ECTCommObj, ctr.DbMisBasePuro_get, AppState.IsGridVisible)
+                                                        ctr.VarAddressAndSize.RicalcolaIndirizzoASize(AppContext.AppContext.CommChannels(0).ECTCommObj, ctr.DbMisBasePuro_get, MelriZaCommonModule.IsGridVisible)
 
-                                                        AppState.ItemControllers(ctr.windowindex).BindControlVariable(True, ctr, -1, False, False, True)
+                                                        MelriZaCommonModule.ItemControllers(ctr.windowindex).BindControlVariable(True, ctr, -1, False, False, True)
                                                     End If
 
                                             End Select
@@ -658,21 +658,21 @@ Partial Module CalibrationTools
 
                             ' RefreshSelection runs both before and after the window refresh and
                             ' read.
-                            AppState.ItemControllers(j).RefreshSelection(3, False)
+                            MelriZaCommonModule.ItemControllers(j).RefreshSelection(3, False)
 
                             RefreshWindowControls(j)
 
-                            AppState.ItemControllers(j).ReadAllControls("", False)
-                            AppState.ItemControllers(j).DeselectAll()
+                            MelriZaCommonModule.ItemControllers(j).ReadAllControls("", False)
+                            MelriZaCommonModule.ItemControllers(j).DeselectAll()
                             FormManagement.FormController.ActiveControl = Nothing
-                            AppState.ItemControllers(j).PendingItems.Clear()
-                            AppState.ItemControllers(j).RefreshSelection(3, False)
+                            MelriZaCommonModule.ItemControllers(j).PendingItems.Clear()
+                            MelriZaCommonModule.ItemControllers(j).RefreshSelection(3, False)
 
                     End Select
 
                     ' This runs for every loaded window with objects, including a calibration
                     ' window closed above.
-                    AppState.ItemControllers(j).ApplyChangesToSelection(False, True)
+                    MelriZaCommonModule.ItemControllers(j).ApplyChangesToSelection(False, True)
 
                 End If
 
