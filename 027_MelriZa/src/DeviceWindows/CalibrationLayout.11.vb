@@ -530,7 +530,7 @@ SuccElement:
         AddHandler _valueTextBox.MouseDown, AddressOf OnMiddleMouseDown
 
 
-        _valueSlider = New MelriZa.Controllo_SliderDouble2
+        _valueSlider = New MelriZa.Controllo_SliderDouble
         With _valueSlider
             .Name = "Slif"
             .TabStop = False

@@ -76,7 +76,7 @@ Partial Friend Class CalibrationLayout
     Private _activeSlot As Integer
     Private _valueTextBox As TextBox
 
-    Private _valueSlider As Controllo_SliderDouble2
+    Private _valueSlider As Controllo_SliderDouble
 
     Public EditedControl As CtrlWinClass
     Private StatusRows() As CommEntry

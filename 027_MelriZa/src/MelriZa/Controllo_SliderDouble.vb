@@ -237,5 +237,16 @@ Public Class Controllo_SliderDouble
         End If
     End Sub
 
+    ''' <summary>
+    ''' The window and the key of the control (CtrlWinClass.MyKeyInCollection) this slider edits.
+    ''' </summary>
+    Public WindowIndex As Integer
+    Public ControlKey As String
+
+    Public Sub SetWindowIndexAndControlKey(ByVal index As Integer, ByVal key As String)
+        WindowIndex = index
+        ControlKey = key
+    End Sub
+
 End Class
 End Namespace

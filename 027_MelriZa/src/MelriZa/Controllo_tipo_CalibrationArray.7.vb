@@ -42,12 +42,6 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
     End Function
 
-    Private Function IsRowVisible(ByVal riga As Integer) As Boolean
-
-        Return Grid_New.Rows(riga - 1).Visible
-
-    End Function
-
     Private Function IsColumnVisible2(ByVal col As Integer) As Boolean
 
         Return Grid_New.Columns(col - 1).Visible

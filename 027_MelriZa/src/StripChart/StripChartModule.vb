@@ -61,7 +61,7 @@ Namespace StripChart
 
             Public _channelIds() As Integer
             Private _channelBounds() As ChannelBounds
-            Private _owner As VEAXKUri1SumupvQThgK.t2Rg0IriRnbGHf7PPinK
+            Private _owner As VEAXKUri1SumupvQThgK.DisplayController
 
             Private _windowIndex As Integer
 
@@ -2205,7 +2205,7 @@ Namespace StripChart
             End Function
 
 
-            Public Sub New(ByVal owner As VEAXKUri1SumupvQThgK.t2Rg0IriRnbGHf7PPinK)
+            Public Sub New(ByVal owner As VEAXKUri1SumupvQThgK.DisplayController)
 
                 MyBase.New()
 

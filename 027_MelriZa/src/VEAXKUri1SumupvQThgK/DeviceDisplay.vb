@@ -2,7 +2,7 @@ Imports DevComponents.DotNetBar
 Imports TalvaLor
 
 Namespace VEAXKUri1SumupvQThgK
-Friend Partial Class DeviceDisplay
+Partial Friend Class DisplayController
 
    ''' <summary>
    ''' A default entry has Text Nothing and Index 0.

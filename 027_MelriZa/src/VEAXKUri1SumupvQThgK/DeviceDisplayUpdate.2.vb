@@ -10,7 +10,7 @@ Imports W7kHE9rWcbWLx9JQ3mTM
 Imports AppContext.AppContext
 
 Namespace VEAXKUri1SumupvQThgK
-    Partial Friend Class DeviceDisplayUpdate
+    Partial Friend Class DisplayController
 
         ''' <summary>
         ''' Lays out one control e. In compact mode (AggregatoreControlliMisurePotenziometriQuad)

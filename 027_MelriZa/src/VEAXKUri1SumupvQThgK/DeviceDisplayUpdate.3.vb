@@ -5,7 +5,7 @@ Imports CalneZa.EvneZa
 Imports CalneZa.ECTCalibrationMethods
 
 Namespace VEAXKUri1SumupvQThgK
-    Partial Friend Class DeviceDisplayUpdate
+    Partial Friend Class DisplayController
 
         Public ScreenIndex As Short
 

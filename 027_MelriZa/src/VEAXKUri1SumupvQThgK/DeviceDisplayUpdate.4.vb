@@ -7,7 +7,7 @@ Imports AccessControl
 Imports ApplicationRuntime
 
 Namespace VEAXKUri1SumupvQThgK
-Partial Friend Class DeviceDisplayUpdate
+Partial Friend Class DisplayController
 
     Public Sub RefreshControls()
         Dim pot_decimalvalue_raw As ULong
@@ -625,7 +625,7 @@ Partial Friend Class DeviceDisplayUpdate
             If MelriZaCommonModule.ItemControllers(CInt(windowindex)).EditorsByKey.ContainsKey(CtrlMsg.MyKeyInCollection) Then
                 Dim AnalizzatoreTemp As MelriZa.ValueWriterClass = MelriZaCommonModule.ItemControllers(CInt(windowindex)).EditorsByKey(CtrlMsg.MyKeyInCollection)
                 Dim EditFreedomTextBox As TextBox = AnalizzatoreTemp.EditFreedomTextBox
-                Dim EditFreedomSlider As MelriZa.Controllo_SliderDouble2 = AnalizzatoreTemp.EditFreedomSlider
+                Dim EditFreedomSlider As MelriZa.Controllo_SliderDouble = AnalizzatoreTemp.EditFreedomSlider
                 Dim UGauge As MelriZa.Controllo_tipo_misura
                 Dim ProprietàScrittura As Boolean
 

@@ -17,8 +17,7 @@ Imports AppContext
 
 
 Namespace VEAXKUri1SumupvQThgK
-Partial Class DeviceDisplayUpdate
-    Private _hasPendingRedraw As Boolean
+Partial Friend Class DisplayController
     Dim _backgroundFolder As String = ""
     Dim _dirtyMarker As String = ""
     Dim DefaultBackGroundUseImage As Boolean = False
@@ -43,16 +42,6 @@ Partial Class DeviceDisplayUpdate
     Dim _isRefreshing As Boolean
     Dim PendingWrites As New List(Of BookWritingClass)
 
-    Private _lastKeyTick As Long
-    Private _cachedLeft As Integer
-    Private _cachedTop As Integer
-    Private _cachedWidth As Integer
-    Private _cachedHeight As Integer
-    Private _fallbackVisible As Boolean
-    Private _dragStartX2 As Integer
-    Private _dragStartY As Integer
-    Private _fallbackWidth As Integer
-    Private _fallbackHeight As Integer
     Private _scrollOffset As Integer
     Private _rowHeight As Integer
     Private _sequenceCounter As Integer = 0
@@ -62,13 +51,9 @@ Partial Class DeviceDisplayUpdate
     Public Event StateChanged As BarCallback
 
     '--- Controlli Schermata Struttura
-    Public FormIndex As Short
 
-    Public ContentPanel As ScreenContent
 
-    Public ChildForm As Object
     
-    Dim _fallbackScreen As ScreenContent
 
 
     Dim _minZoom As Short = 3
@@ -76,25 +61,17 @@ Partial Class DeviceDisplayUpdate
     Dim _maxZoom As Short = 3
 
 
-    Public ChartPane As StripChart.StripChartModule.StripChartController
 
     Public Log As LogClass
     
 
 
-    Public PendingItems As List(Of SelectionEntry)
 
-    Private _dragStartX As Integer
     Private TempOffset As Integer
 
-    Private IsLocked As Boolean
     Dim _displayMode As Short = 2
 
-    Dim UndoCollection As Collection
-    Dim RedoCollection As Collection
-    Public ControlsByKey As Collection
 
-    Private _closeButton As Button
 
     Private _rangeMin As FramedRectangle
     Private _leftRect As FramedRectangle
@@ -103,7 +80,6 @@ Partial Class DeviceDisplayUpdate
 
     Private _loadingPicture As PictureBox
 
-    Private FrontPictureBox As MyPictureBox
     Dim BackPictureBox As MyPictureBox
 
     Public EditorsByKey As New Dictionary(Of String, ValueWriterClass)
@@ -112,8 +88,6 @@ Partial Class DeviceDisplayUpdate
 
     Public Title As String
     Public Subtitle As String
-    Public IsFlagged As Boolean
-    Public WindowIcon As Icon
 
     Public Sub New(ByVal b As ChildForm_METRO, ByVal e As ScreenContent, ByVal i As Short)
         MyBase.New()
@@ -410,12 +384,12 @@ Partial Class DeviceDisplayUpdate
     End Sub
 
     Private Sub OnSliderReleased(ByVal sender As Object)
-        Dim c As Controllo_SliderDouble2 = CType(CType(sender, Control).Parent, Controllo_SliderDouble2)
+        Dim c As Controllo_SliderDouble = CType(CType(sender, Control).Parent, Controllo_SliderDouble)
         ' CInt rounds to the nearest integer and throws OverflowException when the value is
         ' outside the Integer range.
         ApplySliderValue(c, CInt(c.GetSlidingFreedomValueBin))
     End Sub
-    Public Sub ApplySliderValue(ByVal c As Controllo_SliderDouble2, ByVal newValueULONG As Integer)
+    Public Sub ApplySliderValue(ByVal c As Controllo_SliderDouble, ByVal newValueULONG As Integer)
 
 
         Dim valueDouble As Double = c.GetSlidingFreedomValueDouble()
@@ -481,7 +455,7 @@ Partial Class DeviceDisplayUpdate
     End Sub
     Public Sub SetFreedomSliderValue(ByVal co As CtrlWinClass, ByVal valueDouble As Double)
         If EditorsByKey.ContainsKey(co.MyKeyInCollection) Then
-            Dim selectCtrlData As Controllo_SliderDouble2 = EditorsByKey.Item(co.MyKeyInCollection).EditFreedomSlider
+            Dim selectCtrlData As Controllo_SliderDouble = EditorsByKey.Item(co.MyKeyInCollection).EditFreedomSlider
             ' A hidden slider is not updated and keeps its old value.
             If selectCtrlData.Visible Then
                 selectCtrlData.SetSlidingFreedomValueDouble(valueDouble)

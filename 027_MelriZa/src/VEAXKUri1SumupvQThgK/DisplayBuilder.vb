@@ -16,7 +16,7 @@ Imports TalvaLor.ECTDeviceClass
 Imports W7kHE9rWcbWLx9JQ3mTM
 
 Namespace VEAXKUri1SumupvQThgK
-Partial Friend Class DisplayBuilder
+Partial Friend Class DisplayController
 
 #Region "   TryLoadCalibration()"
 	''' <summary>

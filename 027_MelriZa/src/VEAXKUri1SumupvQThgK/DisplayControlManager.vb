@@ -12,14 +12,13 @@ Imports W7kHE9rWcbWLx9JQ3mTM
 Imports woA5lnrLJgb8DW7wwbYh
 
 Namespace VEAXKUri1SumupvQThgK
-Partial Friend Class DisplayControlManager
+Partial Friend Class DisplayController
 
     ''' <summary>
     ''' Keyed by each CtrlWinClass's MyKeyInCollection and holding measure, LED, gauge,
     ''' potentiometer and memory dump wrappers together. Visual Basic Collection string keys ignore
     ''' case. Indexing with a missing key throws, and so does a cast to the wrong wrapper type.
     ''' </summary>
-    Public ControlsByKey As Collection
 
 #Region "Comandi"
 

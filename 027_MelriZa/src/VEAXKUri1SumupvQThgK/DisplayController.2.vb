@@ -8,7 +8,6 @@ Imports App.DeviceStatus
 Imports woA5lnrLJgb8DW7wwbYh
 Namespace VEAXKUri1SumupvQThgK
 Partial Friend Class DisplayController
-    Private FrontPictureBox As MyPictureBox
 #Region "Screen"
     Private Sub PictureMouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         If e.Button = MouseButtons.Left Then

@@ -7,61 +7,43 @@ Imports W7kHE9rWcbWLx9JQ3mTM
 Namespace VEAXKUri1SumupvQThgK
 Partial Friend Class DisplayController
 
-    Private _backgroundImage As Image
 
     ''' <summary>
     ''' larghezza del controllo del form quando è stata eseguita l'ultima modifica
     ''' </summary>
     ''' <remarks></remarks>
-    Private _cachedWidth As Integer
     ''' <summary>
     ''' altezza massima del controllo del form quando è stata eseguita l'ultima modifica
     ''' </summary>
     ''' <remarks></remarks>
-    Private _cachedHeight As Integer
 
     ''' <summary>
     ''' This is reused as a list of write-order values by SelectFirstEditableByOrder and is cleared
     ''' on each call.
     ''' </summary>
-    Private _selectedIndexes As List(Of Integer)
 
     ''' <summary>
     ''' indice del form a cui appartiene lo screencontent
     ''' </summary>
     ''' <remarks></remarks>
-    Public FormIndex As Short
     ''' <summary>
     ''' riferimento al controllo Screencontent su cui è disegnato il filepage
     ''' </summary>
     ''' <remarks></remarks>
-    Public ContentPanel As MelriZa.ScreenContent
     ''' <summary>
     ''' riferimento al form che contiene il sc
     ''' </summary>
     ''' <remarks></remarks>
-    Public ChildForm As Object
-    Private _fallbackScreen As MelriZa.ScreenContent
-    Public ChartPane As DImRfqrd6ZDpcNd5xrNX.StripChartModule.StripChartController
 
     ''' <summary>
     ''' These are the key and size of each selected control at the last rebuild. RefreshSelection
     ''' compares against them to detect a change.
     ''' </summary>
-    Public PendingItems As List(Of SelectionEntry)
 
-    Private IsLocked As Boolean
 
-    Private _closeButton As Button
 
-    Private _rangeMin As MelriZaCommonModule.FramedRectangle
-    Private _leftRect As MelriZaCommonModule.FramedRectangle
-    Private _bottomRect As MelriZaCommonModule.FramedRectangle
-    Private _rangeDefault As MelriZaCommonModule.FramedRectangle
 
-    Private BackPictureBox As MelriZa.MyPictureBox
 
-    Public IsFlagged As Boolean
 
     Public Sub OnSliderFocusChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim cod As String
@@ -77,7 +59,7 @@ Partial Friend Class DisplayController
             Exit Sub
         End If
 
-        Dim myslider As MelriZa.Controllo_SliderDouble2 = CType(sender, MelriZa.Controllo_SliderDouble2)
+        Dim myslider As MelriZa.Controllo_SliderDouble = CType(sender, MelriZa.Controllo_SliderDouble)
         Dim found As Boolean = False
         Dim cc As CtrlWinClass = CalibrationTools.FindControlByKey(myslider.ControlKey, found)
         If found Then
@@ -101,7 +83,7 @@ Partial Friend Class DisplayController
     Public Sub OnSliderMiddleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         Dim myKeyInCollection As String
         If e.Button = Windows.Forms.MouseButtons.Middle Then
-            myKeyInCollection = CType(sender, MelriZa.Controllo_SliderDouble2).ControlKey
+            myKeyInCollection = CType(sender, MelriZa.Controllo_SliderDouble).ControlKey
             Dim handled As Boolean = False
             HandleKeyPress(myKeyInCollection, 13, handled)
         End If
@@ -111,7 +93,7 @@ Partial Friend Class DisplayController
         Dim increment As Integer = 16
         ' Holding Shift is passed to incrementa and decrementa.
         Dim moltiplica_per_pagina_indexed As Boolean = My.Computer.Keyboard.ShiftKeyDown
-        Dim myslider As MelriZa.Controllo_SliderDouble2 = CType(sender, MelriZa.Controllo_SliderDouble2)
+        Dim myslider As MelriZa.Controllo_SliderDouble = CType(sender, MelriZa.Controllo_SliderDouble)
         ' The wheel is ignored when no writers are enabled, and a zero delta does nothing.
         If HasEnabledWriters() = False Then Exit Sub
 

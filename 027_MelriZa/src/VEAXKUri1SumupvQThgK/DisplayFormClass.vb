@@ -1,24 +1,19 @@
 Namespace VEAXKUri1SumupvQThgK
-    Partial Friend Class DisplayFormClass
+    Partial Friend Class DisplayController
 
         ''' <summary>
         ''' Number of updatable controls found in the last layout pass. It is used as the scrollbar
         ''' Maximum.
         ''' </summary>
-        Private _sequenceCounter As Integer
-        Private _selectedIndexes As List(Of Integer)
         '*************************************
         Public IdxWin As Short
-        Public ContentPanel As MelriZa.ScreenContent
 
-        Public ChartPane As StripChart.StripChartModule.StripChartController
 
         Private UndoCollection As Collection
         Private RedoCollection As Collection
 
         Public ControlsByKey As Collection
 
-        Private _closeButton As System.Windows.Forms.Button
 
 
         ''' <summary>

@@ -10,12 +10,9 @@ Imports DialogService
 Imports W7kHE9rWcbWLx9JQ3mTM
 
 Namespace VEAXKUri1SumupvQThgK
-Partial Friend Class DisplayManager
+Partial Friend Class DisplayController
 
     Public FormIndex As Short
-    Public ContentPanel As ScreenContent
-    Public ControlsByKey As Collection
-    Public EditorsByKey As Dictionary(Of String, ValueWriterClass)
 
     ''' <summary>
     ''' Builds one live control for b according to b.tipo, wires its mouse handlers and registers it

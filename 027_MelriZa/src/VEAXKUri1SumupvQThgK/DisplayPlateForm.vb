@@ -10,19 +10,14 @@ Imports CalneZa.StringModule
 Imports W7kHE9rWcbWLx9JQ3mTM
 
 Namespace VEAXKUri1SumupvQThgK
-    Partial Friend Class DisplayPlateForm
+    Partial Friend Class DisplayController
         ''' <summary>
         ''' This is a re-entrancy guard for ProcessNextWrite. It is set only while a write is in
         ''' progress.
         ''' </summary>
-        Private _isRefreshing As Boolean
         ''' <summary>
         ''' Items are handled head-first, one per ProcessNextWrite call.
         ''' </summary>
-        Private PendingWrites As List(Of BookWritingClass)
-        Public FormIndex As Short
-        Public PendingItems As List(Of SelectionEntry)
-        Private _loadingPicture As System.Windows.Forms.PictureBox
 
         ''' <summary>
         ''' This returns False when busy or when the queue is empty, and True when the head item was

@@ -1,10 +1,8 @@
 Imports TalvaLor
 
 Namespace VEAXKUri1SumupvQThgK
-Partial Friend Class DisplayWindow
-    Public WindowIndex As Short
+Partial Friend Class DisplayController
     Private _dragStartX, _dragStartY As Integer
-    Public IsFlagged As Boolean
 
     ''' <summary>
     ''' Each menu command string maps to one action, and an unrecognised string does nothing. The

@@ -13,7 +13,7 @@ Imports iuFauErhMHZQtTOM0FKF
 Imports W7kHE9rWcbWLx9JQ3mTM
 
 Namespace VEAXKUri1SumupvQThgK
-Partial Friend Class DisplayWindow
+Partial Friend Class DisplayController
 
     ''' <summary>
     ''' Adds new elements of kind tipo at the drag start position. 1 is text, 2, 4 and 5 are channel

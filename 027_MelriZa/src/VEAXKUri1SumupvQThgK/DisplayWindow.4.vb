@@ -1,13 +1,11 @@
 Imports MelriZa
 
 Namespace VEAXKUri1SumupvQThgK
-Partial Friend Class DisplayWindow
+Partial Friend Class DisplayController
     Public PageKey As String
-    Dim _dirtyMarker As String
     Public WindowIcon As Icon
 
     Dim _hasPendingRedraw As Boolean
-    Dim RefreshTimer As System.Windows.Forms.Timer
     Dim _fallbackVisible As Boolean
 
     'ContentPanel rappresenta il riferimento alla form collocata all'interno della child
@@ -19,7 +17,6 @@ Partial Friend Class DisplayWindow
     'ChildForm rappresenta il riferimento alla child form
 
     Dim _closeButton As Button
-    Public EditorsByKey As Dictionary(Of String, ValueWriterClass)
 
     Public Event BarCloseRequested As BarCallback
 

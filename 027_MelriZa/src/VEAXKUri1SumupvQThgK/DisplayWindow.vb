@@ -17,12 +17,7 @@ Imports App.DeviceStatus
 Imports W7kHE9rWcbWLx9JQ3mTM
 
 Namespace VEAXKUri1SumupvQThgK
-Friend Partial Class DisplayWindow
-    Public ChartPane As StripChart.StripChartModule.StripChartController
-    Public FormIndex As Short
-    Public ContentPanel As MelriZa.ScreenContent
-    Private FrontPictureBox As MelriZa.MyPictureBox
-    Public ChildForm As Object
+Partial Friend Class DisplayController
 
     Public Sub MoveMarker(ByVal x As Integer, ByVal y As Integer)
         ' The marker is brought to the front before being shown, so it is drawn above the

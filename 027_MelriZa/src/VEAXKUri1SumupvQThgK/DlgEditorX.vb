@@ -9,16 +9,14 @@ Imports BRISATIX3StateControl
 Imports DevComponents.Instrumentation
 
 Namespace VEAXKUri1SumupvQThgK
-Partial Friend Class DlgEditorX
+Partial Friend Class DisplayController
 
     ''' <summary>
     ''' Index into FormStates and ControlCache for the form this editor belongs to.
     ''' </summary>
-    Public FormIndex As Short
     ''' <summary>
     ''' Looked up by CtrlWinClass.MyKeyInCollection to reach the hosted control.
     ''' </summary>
-    Public ControlsByKey As Collection
 
     '----------------------------------------------------------------------------------------------------------
     Sub MovePointerByKey(ByVal KKey As Integer)

@@ -16,24 +16,16 @@ Imports MenuHelpers
 Imports qIvtJsrW8v5l3pMirm7C
 
 Namespace VEAXKUri1SumupvQThgK
-Partial Class FormFinestraCE
+Partial Friend Class DisplayController
 
 
-    Dim _backgroundFolder As String
-    Dim _dirtyMarker As String
-    Dim _backgroundImage As Drawing.Image
-    Private _pollTimer As Timer
     Public MyFormIndex As Short
     Public ContentPanel As MelriZa.ScreenContent
     Public ChildForm As Object
-    Private _fallbackScreen As MelriZa.ScreenContent
     Public ChartPane As StripChart.StripChartModule.StripChartController
-    Public PendingItems As List(Of SelectionEntry)
     ''' <summary>
     ''' Where the right click opened the context menu.
     ''' </summary>
-    Dim _dragStartX As Integer
-    Dim _dragStartY As Integer
     ''' <summary>
     ''' True only while a left-button area drag started in this window. MouseDown sets it and
     ''' MouseUp clears it. It is separate from CalibrationTools.IsLocked.

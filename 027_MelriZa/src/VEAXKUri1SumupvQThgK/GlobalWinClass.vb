@@ -5,16 +5,12 @@ Imports EvneZa = CalneZa.EvneZa
 
 
 Namespace VEAXKUri1SumupvQThgK
-Partial Friend Class GlobalWinClass
+Partial Friend Class DisplayController
 
 
-    Private RefreshTimer As System.Windows.Forms.Timer
-    Private PendingWrites As List(Of MelriZa.BookWritingClass)
-    Public WindowIndex As Short
     ''' <summary>
     ''' Editors are found by the key stored in each text box's Tag.
     ''' </summary>
-    Public EditorsByKey As Dictionary(Of String, MelriZa.ValueWriterClass)
 
     Public Sub GetMeasureDatabaseNames(ByRef baseName As String, ByRef basePath As String, ByRef fullName As String, ByRef fullPath As String)
         Dim currentName As String = ""
@@ -47,9 +43,9 @@ Partial Friend Class GlobalWinClass
     Public Sub OnSliderKeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
         Dim handled As Boolean = False
         Dim keyCode As Integer = Asc(e.KeyChar)
-        Dim slider As MelriZa.Controllo_SliderDouble2
+        Dim slider As MelriZa.Controllo_SliderDouble
         ' The key press comes from a child control, so the slider is its parent.
-        slider = CType(DirectCast(sender, Control).Parent, MelriZa.Controllo_SliderDouble2)
+        slider = CType(DirectCast(sender, Control).Parent, MelriZa.Controllo_SliderDouble)
 
         HandleKeyPress(slider.ControlKey, keyCode, handled)
         ' Swallows the character so that a handled "+" or "-" is not also typed into the box.
@@ -71,7 +67,7 @@ Partial Friend Class GlobalWinClass
     Public Sub HandleKeyPress(ByVal key As String, ByVal keyCode As Integer, ByRef handled As Boolean)
         ' Unknown keys return early and leave handled as the caller passed it.
         If EditorsByKey.ContainsKey(key) = False Then Exit Sub
-        Dim slider As MelriZa.Controllo_SliderDouble2
+        Dim slider As MelriZa.Controllo_SliderDouble
         Dim textBox As System.Windows.Forms.TextBox
         slider = EditorsByKey.Item(key).EditFreedomSlider
         textBox = EditorsByKey.Item(key).EditFreedomTextBox
@@ -200,7 +196,7 @@ Partial Friend Class GlobalWinClass
         If ConvertInput(ctrl, input, False, value, formatted, hexValue) Then
             If EditorsByKey.ContainsKey(ctrl.MyKeyInCollection) Then
 
-                Dim slider As MelriZa.Controllo_SliderDouble2
+                Dim slider As MelriZa.Controllo_SliderDouble
                 slider = EditorsByKey.Item(ctrl.MyKeyInCollection).EditFreedomSlider
                 If slider IsNot Nothing Then
 

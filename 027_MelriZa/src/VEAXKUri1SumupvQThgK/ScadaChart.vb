@@ -8,10 +8,9 @@ Imports W7kHE9rWcbWLx9JQ3mTM
 Imports FormHandling
 
 Namespace VEAXKUri1SumupvQThgK
-Partial Friend Class ScadaChart
+Partial Friend Class DisplayController
 
     Public CurrentWindowIndex As Short
-    Public PendingItems As List(Of SelectionEntry)
 
     Public Function PasteSelectedControls(ByVal incrX As Integer, ByVal incrY As Integer, ByRef CollectionCtrlToSel() As String) As Boolean
         Dim OKCriterio1 As Boolean

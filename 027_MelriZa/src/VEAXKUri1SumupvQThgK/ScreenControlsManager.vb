@@ -17,15 +17,12 @@ Imports gLW5RSrSGkRMrniuSOLR
 Imports AppAccessors
 
 Namespace VEAXKUri1SumupvQThgK
-Partial Friend Class ScreenControlsManager
+Partial Friend Class DisplayController
 
     ''' <summary>
     ''' ControlsByKey holds display controls keyed by each CtrlWinClass's MyKeyInCollection. The
     ''' typed getters below cast the stored item to the requested type.
     ''' </summary>
-    Public ContentPanel As ScreenContent
-    Public PendingItems As List(Of SelectionEntry)
-    Public ControlsByKey As Collection
 
     Public Sub SetPointerSnapInterval(ByVal ctrl As CtrlWinClass, ByVal interval As Double)
         Dim pot As MelriZa.Controllo_tipo_potenziometro

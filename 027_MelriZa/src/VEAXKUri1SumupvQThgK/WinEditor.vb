@@ -2,7 +2,7 @@ Imports B = TalvaLor
 Imports C = CalneZa
 
 Namespace VEAXKUri1SumupvQThgK
-    Partial Friend Class WinEditor
+    Partial Friend Class DisplayController
 
 #Region "VARIABILI"
 
@@ -11,7 +11,6 @@ Namespace VEAXKUri1SumupvQThgK
         ''' Minimum gap in milliseconds between handled keys, compared against
         ''' Environment.TickCount.
         ''' </summary>
-        Private _defaultDelay As Long
         Private _lastKeyTick As Long
         Private _cachedLeft As Integer 'Position_x
         Private _cachedTop As Integer 'Position_y
@@ -21,15 +20,10 @@ Namespace VEAXKUri1SumupvQThgK
         ''' These four fields stand in for the child bounds while ChildForm is Nothing.
         ''' </summary>
         Private _dragStartX2 As Integer 'Left
-        Private _dragStartY As Integer 'Top
         Private _fallbackWidth As Integer 'Width
         Private _fallbackHeight As Integer 'Height
 
         Public WindowIndex As Short
-        Public ContentPanel As MelriZa.ScreenContent
-        Public ChildForm As Object
-        Private _fallbackScreen As MelriZa.ScreenContent
-        Public PendingItems As List(Of SelectionEntry)
 #End Region
 
 #Region "EVENTI"

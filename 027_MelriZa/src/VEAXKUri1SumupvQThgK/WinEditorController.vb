@@ -6,7 +6,7 @@ Imports App.DeviceStatus
 Imports App.KnobControl
 
 Namespace VEAXKUri1SumupvQThgK
-Partial Friend Class WinEditorController
+Partial Friend Class DisplayController
 
     Public Function ReadControls(ByVal subset As String, ByVal lowpriority As Boolean) As Integer
         Dim IsOk As Boolean
@@ -504,15 +504,15 @@ Partial Friend Class WinEditorController
     End Sub
 
     Public Sub OnSliderParentEvent(ByVal sender As Object, ByVal e As System.EventArgs)
-        ' The sender must be a child of a Controllo_SliderDouble2; any other parent makes the cast
+        ' The sender must be a child of a Controllo_SliderDouble; any other parent makes the cast
         ' throw.
-        Dim t As Controllo_SliderDouble2 = CType(CType(sender, System.Windows.Forms.Control).Parent, Controllo_SliderDouble2)
+        Dim t As Controllo_SliderDouble = CType(CType(sender, System.Windows.Forms.Control).Parent, Controllo_SliderDouble)
         ApplySliderValue(t, e)
 
     End Sub
 
     Public Sub ApplySliderValue(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim CurrentSlider As Controllo_SliderDouble2 = CType(sender, Controllo_SliderDouble2)
+        Dim CurrentSlider As Controllo_SliderDouble = CType(sender, Controllo_SliderDouble)
         Dim i As Boolean = False
         Dim kCurrentTag_ As CtrlWinClass
         kCurrentTag_ = CalibrationTools.FindControlByKey(CurrentSlider.ControlKey, i)

@@ -2,7 +2,7 @@ Imports TalvaLor
 Imports MelriZa
 
 Namespace VEAXKUri1SumupvQThgK
-Partial Friend Class WinEditorManager
+Partial Friend Class DisplayController
     ''' <summary>
     ''' Sets the state of the context menu entries for this editor window. The order of steps
     ''' matters. First comes a generic pass driven by Modifica_Abilitata, permission and Frozen.

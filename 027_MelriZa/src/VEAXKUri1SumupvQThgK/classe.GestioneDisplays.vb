@@ -7,20 +7,11 @@ Imports App.KnobControl
 Imports qIvtJsrW8v5l3pMirm7C
 
 Namespace VEAXKUri1SumupvQThgK
-Partial Friend Class GestioneDisplays
+Partial Friend Class DisplayController
 
-    Private _backgroundFolder As String
 
 	Public SpyNumber As Short
-    Public ContentPanel As ScreenContent
-	Public ChildForm As Object
-	Private _fallbackScreen As ScreenContent
-    Public PendingItems As List(Of SelectionEntry)
 
-	Private UndoCollection As Collection
-	Private RedoCollection As Collection
-    Public ControlsByKey As Collection
-	Private LineConfigs() As ColumnSetting
 
     ''' <summary>
     ''' This succeeds only when exactly three controls are selected and they are tipo 2 controls

@@ -10,18 +10,8 @@ Imports B1GLpFrRqhsRiryP1Pjt
 Imports qIvtJsrW8v5l3pMirm7C
 
 Namespace VEAXKUri1SumupvQThgK
-Partial Friend Class frmWinEditor
+Partial Friend Class DisplayController
 #Region " DECLARATIONS "
-    Private RefreshTimer As Timer
-    Private PendingWrites As List(Of BookWritingClass)
-    Public WindowIndex As Short
-    Public ContentPanel As ScreenContent
-    Public PendingItems As List(Of SelectionEntry)
-    Private IsLocked As Boolean
-    Private UndoCollection As Collection
-    Private RedoCollection As Collection
-    Private FrontPictureBox As MyPictureBox
-    Public EditorsByKey As Dictionary(Of String, ValueWriterClass)
 #End Region
 
 #Region " DICHIARAZIONE FREEDOM "
@@ -76,7 +66,7 @@ Partial Friend Class frmWinEditor
         ACurrentValueWriter.Enabled = True
 
         Dim Freedom_TextBox As TextBox = EditorsByKey.Item(MyctrlWin.MyKeyInCollection).EditFreedomTextBox
-        Dim Freedom_Slider As Controllo_SliderDouble2 = EditorsByKey.Item(MyctrlWin.MyKeyInCollection).EditFreedomSlider
+        Dim Freedom_Slider As Controllo_SliderDouble = EditorsByKey.Item(MyctrlWin.MyKeyInCollection).EditFreedomSlider
 
         ' A reused editor gets fresh text only when it is hidden. That also triggers a single
         ' re-centring of the slider further down.
@@ -281,7 +271,7 @@ Partial Friend Class frmWinEditor
                                 If ctrlwinSender_FromKeys.CustomSliderManagement Then
                                     If ctrlwinSender_FromKeys.SliderNonAutomaticDisabling Then
                                         Dim To_Disable As Boolean = True
-                                        Dim MyFreeSlider As Controllo_SliderDouble2
+                                        Dim MyFreeSlider As Controllo_SliderDouble
                                         MyFreeSlider = EditorsByKey.Item(value).EditFreedomSlider
                                         ' For controls that manage their own slider and opt out of
                                         ' automatic disabling, a visible slider stays on screen

@@ -13,11 +13,7 @@ Imports App.DeviceStatus
 Imports AppAccessors
 
 Namespace VEAXKUri1SumupvQThgK
-    Partial Friend Class t2Rg0IriRnbGHf7PPinK
-        Public WindowIndex As Short
-        Public ContentPanel As ScreenContent
-        Private FrontPictureBox As MyPictureBox
-        Private BackPictureBox As MyPictureBox
+    Partial Friend Class DisplayController
         Sub OnStatusLabelClick(ByVal sender As Object, ByVal e As System.EventArgs)
             Dim StatusLabel = DirectCast(sender, ToolStripStatusLabel)
             Dim DeviceId As String = StatusLabel.Tag

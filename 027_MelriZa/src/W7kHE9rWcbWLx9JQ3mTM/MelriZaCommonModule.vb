@@ -112,7 +112,6 @@ Partial Friend Module MelriZaCommonModule
     Public RetryLimit As Integer
 
     Public RecentFiles As New List(Of String)
-    Public StateInfo As DisplayStateInfo
     ''' <summary>
     ''' Declared without New, unlike RecentFiles, so it is Nothing until assigned.
     ''' </summary>
