@@ -153,7 +153,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
 #Region "MOUSE DOWN"
 
-    Private Sub HandleMouseClick(button As Windows.Forms.MouseButtons)
+    Private Sub HandleMouseClick(button As System.Windows.Forms.MouseButtons)
         ' Right clicks are handled by ProcessMouseDownEventIn2dChart, which raises
         ' CalibrationArray_MouseDown, so they never move the cursor here.
         If button = MouseButtons.Right Then Exit Sub

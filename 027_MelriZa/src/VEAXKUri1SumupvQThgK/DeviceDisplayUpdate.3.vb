@@ -35,7 +35,7 @@ Namespace VEAXKUri1SumupvQThgK
         End Sub
 
 
-        Public Sub UpdateStatusStrip()
+        Public Sub UpdateDeviceStatusStrip()
 
             ' While a write operation is flagged, this method updates nothing at all, not even the
             ' session strip.
