@@ -1106,7 +1106,7 @@ Namespace ApplicationRuntime
                                             Dim varAddress As New AddressS
                                             If MelriZaCommonModule.FormStates(windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
                                                 Dim calibrationAddress As New AddressS
-                                                calibrationAddress = GetCalibrationAddress(AppContext.AppContext.OwnerForm, control)
+                                                calibrationAddress = GetCalibrationAddress(AppContext.AppContext.MainForm, control)
                                                 If calibrationAddress.IsOK() Then
                                                     ' In calibration mode the address is the calibration
                                                     ' base plus the variable's CalibrationOffset. It is
@@ -1731,7 +1731,7 @@ Namespace ApplicationRuntime
                     KnobController.IsCommunicating = False
                     KnobController.HandleKnobLinkState()
                     MainWindowModule.SetPotCommandOff()
-                    MessageBoxHelper.ShowMessage(AppContext.AppContext.OwnerForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageIndex, MelriZaCommonModule.OperatorName, MsgBoxStyle.Exclamation, 97, Nothing)
+                    MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageIndex, MelriZaCommonModule.OperatorName, MsgBoxStyle.Exclamation, 97, Nothing)
                 Else
                     KnobController.IsCommunicating = True
                     KnobController.HandleKnobLinkState()
@@ -2155,7 +2155,7 @@ Namespace ApplicationRuntime
                         If Not tableStart.IsOK() Then
                             If Not silent Then
                                 Dim noArgs() As String = New String() {}
-                                MessageBoxHelper.ShowMessage(AppContext.AppContext.OwnerForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageIndex, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 32, noArgs)
+                                MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageIndex, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 32, noArgs)
                             End If
                             deviceDataSet.Dispose()
                             Return address

@@ -37,15 +37,15 @@ Module CalibrationLoader
         deviceindex = AppContext.AppContext.DeviceCatalog.GetDevice_MainIndex(NomeDevice)
         If deviceindex < 0 Then Exit Sub
         'Sistema path e nome del dbase selezionato come sorgente dati.
-        If MelriZaCommonModule.FormStates(windowindex).setCurrentDtb(AppContext.AppContext.ApplicationPath,
-                                  AppContext.AppContext.DevicesPath,
+        If MelriZaCommonModule.FormStates(windowindex).setCurrentDtb(AppContext.AppContext.MainForm,
+                                  AppContext.AppContext.RemoteDeviceManager,
                                   NomeDevice,
                                   AppContext.AppContext.DeviceCatalog
                                   ) = False Then Exit Sub
 
         Exists = False
         Call TalvaLor.DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog,
-                                                   AppContext.AppContext.Channels(0).ECTCommObj,
+                                                   AppContext.AppContext.Devices(0).ECTCommObj,
                                                    ClientHelpers.ClientUtilityModule.DeviceKeyList,
                                                    MelriZaCommonModule.IsGridVisible,
                                                    Exists,
@@ -54,9 +54,9 @@ Module CalibrationLoader
                                                    MelriZaCommonModule.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset,
                                                    MelriZaCommonModule.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted,
                                                    NomeDevice, Filename)
-        AppContext.AppContext.Channels(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(MelriZaCommonModule.IsGridVisible, Filename, True, True)
-        CalibrationInfoType.ContenutoCampoPerAperturaMappa = AppContext.AppContext.Channels(0).ECTCommObj.ContenutoCampoGetPassSt(MelriZaCommonModule.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
-        CalibrationInfoType.ContenutoCampoMapDcp = AppContext.AppContext.Channels(0).ECTCommObj.ContenutoCampoCsiFromOpenedDatabase(MelriZaCommonModule.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
+        AppContext.AppContext.Devices(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(MelriZaCommonModule.IsGridVisible, Filename, True, True)
+        CalibrationInfoType.ContenutoCampoPerAperturaMappa = AppContext.AppContext.Devices(0).ECTCommObj.ContenutoCampoGetPassSt(MelriZaCommonModule.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
+        CalibrationInfoType.ContenutoCampoMapDcp = AppContext.AppContext.Devices(0).ECTCommObj.ContenutoCampoCsiFromOpenedDatabase(MelriZaCommonModule.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
         CalibrationInfoType.DescriptorCategory = DescriptorCategory
 
         ' Rows for this category are sorted by Counter, so dati_documento(0) is the lowest-counter
@@ -74,7 +74,7 @@ Module CalibrationLoader
         If (editableRows.Length = 0) Then Exit Sub
 
         'Carica vettore indirizzi assoluti
-        CalibrationInfoType.IndirizzoAssolutoInizioTab1 = AppContext.AppContext.Channels(0).ECTCommObj.Get_XA_AMMStartAddress(inizializza_dati, Filename, dati_documento(0), "XA_AMMStartAddress")
+        CalibrationInfoType.IndirizzoAssolutoInizioTab1 = AppContext.AppContext.Devices(0).ECTCommObj.Get_XA_AMMStartAddress(inizializza_dati, Filename, dati_documento(0), "XA_AMMStartAddress")
         If Not CalibrationInfoType.IndirizzoAssolutoInizioTab1.IsOK Then
             Exit Sub
         End If
@@ -83,7 +83,7 @@ Module CalibrationLoader
         ' 3 rows it accepts 1 to 3, read as indices 0 to 2 below.
         If (editableRows.Length < selected_table) Then
             Dim messageParameters() As String = {Str(selected_table)}
-            MsgRetValue = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.ApplicationPath, AppContext.AppContext.LanguageIndex, AppContext.AppContext.MessageSource, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 31, messageParameters)
+            MsgRetValue = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageIndex, AppContext.AppContext.MessageSource, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 31, messageParameters)
             Exit Sub
         End If
 
@@ -98,12 +98,12 @@ Module CalibrationLoader
             CalibrationInfoType.ReadOnlyFlag = False
         End If
         CalibrationInfoType.DD_ByteUpdateDelay = DorroLio.ZenbeDor.ByteUpdateDelayFromOpenedDatabase(editableRows(selected_table - 1), "")
-        CalibrationInfoType.IndirizzoAssolutoInizioTabSelezionata = AppContext.AppContext.Channels(0).ECTCommObj.Get_XA_AMMStartAddress(inizializza_dati, Filename, editableRows(selected_table - 1), "XA_AMMStartAddress")
+        CalibrationInfoType.IndirizzoAssolutoInizioTabSelezionata = AppContext.AppContext.Devices(0).ECTCommObj.Get_XA_AMMStartAddress(inizializza_dati, Filename, editableRows(selected_table - 1), "XA_AMMStartAddress")
         If Not CalibrationInfoType.IndirizzoAssolutoInizioTabSelezionata.IsOK Then
             Exit Sub
         End If
 
-        If Not AppContext.AppContext.Channels(0).ECTCommObj.GetLunghezzaTabella(
+        If Not AppContext.AppContext.Devices(0).ECTCommObj.GetLunghezzaTabella(
                                                                                                             inizializza_dati,
                                                                                                             editableRows(selected_table - 1),
                                                                                                             Filename,
@@ -113,13 +113,13 @@ Module CalibrationLoader
                                                                                                             CalibrationInfoType.num_bytes_tabella) Then Exit Sub
 
         'Check parola Write Only------------------------------------------------------------------
-        CalibrationInfoType.Parola_richiesta = AppContext.AppContext.Channels(0).ECTCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(editableRows(selected_table - 1), Filename, CalneZa.EvneZa.ContenutoCampoStpp(CalibrationInfoType.ContenutoCampoMapDcp), Not (CalibrationInfoType.ContenutoCampoPerAperturaMappa = ""), CalibrationInfoType.IndirizzoAssolutoWwTab1)
+        CalibrationInfoType.Parola_richiesta = AppContext.AppContext.Devices(0).ECTCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(editableRows(selected_table - 1), Filename, CalneZa.EvneZa.ContenutoCampoStpp(CalibrationInfoType.ContenutoCampoMapDcp), Not (CalibrationInfoType.ContenutoCampoPerAperturaMappa = ""), CalibrationInfoType.IndirizzoAssolutoWwTab1)
         If CalibrationInfoType.Parola_richiesta Then
             ' A password is required but its address is unreadable: message 32 is shown and
             ' loading stops.
             If Not CalibrationInfoType.IndirizzoAssolutoWwTab1.IsOK Then
                 Dim messageParameters(-1) As String
-                MsgRetValue = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.ApplicationPath, AppContext.AppContext.LanguageIndex, AppContext.AppContext.MessageSource, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 32, messageParameters)
+                MsgRetValue = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageIndex, AppContext.AppContext.MessageSource, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 32, messageParameters)
                 Exit Sub
             End If
             ' The write-word address sits at a fixed offset below the table start; the offset from
@@ -143,9 +143,9 @@ Module CalibrationLoader
             first_check_attivation = False
             reset = False
 
-            If AppContext.AppContext.GridFilterService.Check_Parola_Tabelle(DirectCast(AppContext.AppContext.MainWindow, Form).Text,
+            If AppContext.AppContext.GridFilterService.Check_Parola_Tabelle(DirectCast(AppContext.AppContext.MainForm, Form).Text,
                                MelriZaCommonModule.IsGridVisible,
-                               AppContext.AppContext.Channels(0).ECTCommObj,
+                               AppContext.AppContext.Devices(0).ECTCommObj,
                                Filename,
                                CalibrationInfoType.IndirizzoAssolutoWwTabSelezionata.ReadOnlyAddressValue(),
                                selected_table,
@@ -156,7 +156,7 @@ Module CalibrationLoader
                                reset) Then
                 CalibrationInfoType.Parola_Ok = True
                 Dim enable_reset As Boolean
-                enable_reset = AppContext.AppContext.Channels(0).ECTCommObj.ApriMappa(Filename, CalibrationInfoType.ContenutoCampoPerAperturaMappa, CShort(selected_table), inizializza_dati)
+                enable_reset = AppContext.AppContext.Devices(0).ECTCommObj.ApriMappa(Filename, CalibrationInfoType.ContenutoCampoPerAperturaMappa, CShort(selected_table), inizializza_dati)
 
                 ' reset is read after Check_Parola_Tabelle; when set, the password change is
                 ' announced for this category and table.

@@ -25,11 +25,11 @@ Namespace ClientHelpers
         Public Function CheckRequiredDlls() As Boolean
             Dim bAllFound As Boolean = True
             If Not FileModule.FunctionExists_in_DLL("ecbclientdll.dll", "ecbObj_isConnected") Then
-                DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainOwnerForm, "Can't find 'EcbClientDLL.dll'!", MsgBoxStyle.OkOnly, "!!!")
+                DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, "Can't find 'EcbClientDLL.dll'!", MsgBoxStyle.OkOnly, "!!!")
                 bAllFound = False
             End If
             If Not FileModule.FunctionExists_in_DLL("BinGen.dll", "binaryGenerator") Then
-                DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainOwnerForm, "Can't find 'BinGen.dll'!", MsgBoxStyle.OkOnly, "!!!")
+                DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, "Can't find 'BinGen.dll'!", MsgBoxStyle.OkOnly, "!!!")
                 bAllFound = False
             End If
             Return bAllFound
@@ -48,7 +48,7 @@ Namespace ClientHelpers
             ToastNotification.ToastFont = toastFont
             Dim position As eToastPosition = eToastPosition.BottomCenter
             ' Display time is 50 ms per character; a 40-character message stays 2000 ms.
-            ToastNotification.Show(AppContext.AppContext.MainOwnerForm, strMessage, Nothing, Len(strMessage) * 50, glowColor, position)
+            ToastNotification.Show(AppContext.AppContext.MainForm, strMessage, Nothing, Len(strMessage) * 50, glowColor, position)
         End Sub
 
         Public Sub RememberDevice(strDevice As String)

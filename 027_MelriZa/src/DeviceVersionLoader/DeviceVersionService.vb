@@ -30,7 +30,7 @@ Namespace DeviceVersionLoader
                         ctrlWin.DbMisBasePuro_set(App.DeviceStatus.CalibrationTools.CalibrationDescriptor)
                         ' ctrlWin is a new instance, so the source address is resolved again here,
                         ' and its size comes back through variableSize.
-                        ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible) = AppContext.AppContext.Connections(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(MelriZaCommonModule.IsGridVisible, App.DeviceStatus.CalibrationTools.CalibrationDescriptor, "", "", App.DeviceStatus.CalibrationTools.CalibrationSourceDevice, variableSize)
+                        ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible) = AppContext.AppContext.Devices(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(MelriZaCommonModule.IsGridVisible, App.DeviceStatus.CalibrationTools.CalibrationDescriptor, "", "", App.DeviceStatus.CalibrationTools.CalibrationSourceDevice, variableSize)
                         ' If the address does not resolve, nothing is written and no message is
                         ' shown.
                         If ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).IsOK() Then
@@ -45,19 +45,19 @@ Namespace DeviceVersionLoader
                             Select Case versionCount
                                 Case 0
                                     versionCount = 1
-                                    AppContext.AppContext.Connections(0).ECTCommObj.WriteCAN_numero_versioni(App.DeviceStatus.CalibrationTools.CalibrationDescriptor, ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), versionCount, ctrlWin.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Connections(0).ECTCommObj.DevIDVAR(App.DeviceStatus.CalibrationTools.CalibrationDescriptor).LSBMSB)
+                                    AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(App.DeviceStatus.CalibrationTools.CalibrationDescriptor, ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), versionCount, ctrlWin.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(App.DeviceStatus.CalibrationTools.CalibrationDescriptor).LSBMSB)
                                 Case 1
                                     versionCount = 2
-                                    AppContext.AppContext.Connections(0).ECTCommObj.WriteCAN_numero_versioni(App.DeviceStatus.CalibrationTools.CalibrationDescriptor, ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), versionCount, ctrlWin.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Connections(0).ECTCommObj.DevIDVAR(App.DeviceStatus.CalibrationTools.CalibrationDescriptor).LSBMSB)
+                                    AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(App.DeviceStatus.CalibrationTools.CalibrationDescriptor, ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), versionCount, ctrlWin.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(App.DeviceStatus.CalibrationTools.CalibrationDescriptor).LSBMSB)
                                 Case 2
                                     versionCount = 0
-                                    AppContext.AppContext.Connections(0).ECTCommObj.WriteCAN_numero_versioni(App.DeviceStatus.CalibrationTools.CalibrationDescriptor, ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), versionCount, ctrlWin.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Connections(0).ECTCommObj.DevIDVAR(App.DeviceStatus.CalibrationTools.CalibrationDescriptor).LSBMSB)
+                                    AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(App.DeviceStatus.CalibrationTools.CalibrationDescriptor, ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), versionCount, ctrlWin.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(App.DeviceStatus.CalibrationTools.CalibrationDescriptor).LSBMSB)
                             End Select
                         End If
                     Else
                         ' Also shown when ReadStaticTableAddress found no device name or source
                         ' device, since both cases set enableError.
-                        AppContext.AppContext.Connections(0).ECTCommObj.MessaggioProblemaComunicazione(App.DeviceStatus.CalibrationTools.CalibrationDescriptor, AppContext.AppContext.MenuDatabase, CInt(MelriZaCommonModule.ThresholdLevel), CalneZa.EvneZa.VoceDiDatabaseMenu(AppContext.AppContext.MenuDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_Learn", MelriZaCommonModule.OperatorName, Nothing), False)
+                        AppContext.AppContext.Devices(0).ECTCommObj.MessaggioProblemaComunicazione(App.DeviceStatus.CalibrationTools.CalibrationDescriptor, AppContext.AppContext.MenuDatabase, CInt(MelriZaCommonModule.ThresholdLevel), CalneZa.EvneZa.VoceDiDatabaseMenu(AppContext.AppContext.MenuDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_Learn", MelriZaCommonModule.OperatorName, Nothing), False)
                     End If
                 End If
             End If
@@ -79,10 +79,10 @@ Namespace DeviceVersionLoader
             Dim deviceDescriptor As String = ""
             Dim memoryMapData As New DataSet
             Dim isStaticDevice As Boolean
-            If AppContext.AppContext.DeviceCatalog.MyReadXML_device_MACRO(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, memoryMapData, App.DeviceStatus.CalibrationTools.CalibrationDeviceName, isMacroDevice, 0, False, False, 0, 0, True, isStaticDevice, False, False) Then
-                TalvaLor.DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Connections(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, False, True, True, memoryMapData, isStaticDevice, App.DeviceStatus.CalibrationTools.CalibrationDeviceName, deviceDescriptor)
+            If AppContext.AppContext.DeviceCatalog.MyReadXML_device_MACRO(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, memoryMapData, App.DeviceStatus.CalibrationTools.CalibrationDeviceName, isMacroDevice, 0, False, False, 0, 0, True, isStaticDevice, False, False) Then
+                TalvaLor.DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, False, True, True, memoryMapData, isStaticDevice, App.DeviceStatus.CalibrationTools.CalibrationDeviceName, deviceDescriptor)
                 App.DeviceStatus.CalibrationTools.CalibrationDescriptor = deviceDescriptor
-                App.DeviceStatus.CalibrationTools.AlphaLevel = AppContext.AppContext.Connections(0).ECTCommObj.DevIDVAR(deviceDescriptor).CpVersion
+                App.DeviceStatus.CalibrationTools.AlphaLevel = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(deviceDescriptor).CpVersion
                 ' Of the rows with CalibrationType=1, the one with the lowest Counter supplies
                 ' both addresses.
                 Dim calibrationRows() As DataRow = memoryMapData.Tables("MemoryMap").Select("CalibrationType=1", "Counter ASC")
@@ -133,10 +133,10 @@ Namespace DeviceVersionLoader
                 Dim savedStaticTableAddress As New CalneZa.AddressS
                 ' Captured before any address is resolved and written back just before the status
                 ' read, so that read sees the start address held on entry.
-                savedStaticTableAddress = AppContext.AppContext.Connections(0).ECTCommObj.DevIDVAR(App.DeviceStatus.CalibrationTools.CalibrationDescriptor).StaticTableStartAddress
+                savedStaticTableAddress = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(App.DeviceStatus.CalibrationTools.CalibrationDescriptor).StaticTableStartAddress
                 If App.DeviceStatus.CalibrationTools.CalibrationSourceDevice <> "" Then
                     ctrlWin.DbMisBasePuro_set(App.DeviceStatus.CalibrationTools.CalibrationDescriptor)
-                    ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible) = AppContext.AppContext.Connections(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(MelriZaCommonModule.IsGridVisible, App.DeviceStatus.CalibrationTools.CalibrationDescriptor, "", "", App.DeviceStatus.CalibrationTools.CalibrationSourceDevice, variableSize)
+                    ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible) = AppContext.AppContext.Devices(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(MelriZaCommonModule.IsGridVisible, App.DeviceStatus.CalibrationTools.CalibrationDescriptor, "", "", App.DeviceStatus.CalibrationTools.CalibrationSourceDevice, variableSize)
                     enableError = Not ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).IsOK()
                     If Not enableError Then
                         ctrlWin.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible) = variableSize
@@ -146,7 +146,7 @@ Namespace DeviceVersionLoader
                         AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(App.DeviceStatus.CalibrationTools.CalibrationDeviceName, mainDevice, baseForm, completeForm)
                         ctrlWin.DbMis_set(mainDevice, baseForm, completeForm)
                         Dim versionBuffer(-1) As Byte
-                        readOk = AppContext.AppContext.Connections(0).ECTCommObj.SCO_ReadDataCAN(MelriZaCommonModule.IsGridVisible, App.DeviceStatus.CalibrationTools.CalibrationDescriptor, ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), ctrlWin.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible), bytesRead, versionCount, versionBuffer)
+                        readOk = AppContext.AppContext.Devices(0).ECTCommObj.SCO_ReadDataCAN(MelriZaCommonModule.IsGridVisible, App.DeviceStatus.CalibrationTools.CalibrationDescriptor, ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), ctrlWin.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible), bytesRead, versionCount, versionBuffer)
                         enableError = Not readOk
                     End If
                 End If
@@ -155,16 +155,16 @@ Namespace DeviceVersionLoader
                 staticTableValue = 0
                 statusAddress = 0
                 ctrlWin.DbMisBasePuro_set(App.DeviceStatus.CalibrationTools.CalibrationDescriptor)
-                ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible) = AppContext.AppContext.Connections(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(MelriZaCommonModule.IsGridVisible, App.DeviceStatus.CalibrationTools.CalibrationDescriptor, "", "", App.DeviceStatus.CalibrationTools.CalibrationObjectGuid, variableSize)
+                ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible) = AppContext.AppContext.Devices(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(MelriZaCommonModule.IsGridVisible, App.DeviceStatus.CalibrationTools.CalibrationDescriptor, "", "", App.DeviceStatus.CalibrationTools.CalibrationObjectGuid, variableSize)
                 statusError = Not ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).IsOK()
                 If Not statusError Then
                     ctrlWin.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible) = variableSize
-                    AppContext.AppContext.Connections(0).ECTCommObj.DevIDVAR(App.DeviceStatus.CalibrationTools.CalibrationDescriptor).StaticTableStartAddress = savedStaticTableAddress
+                    AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(App.DeviceStatus.CalibrationTools.CalibrationDescriptor).StaticTableStartAddress = savedStaticTableAddress
                     statusAddress = ctrlWin.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue()
                     Dim statusBuffer(-1) As Byte
                     ' Reads a fixed 1 byte, whereas the version read uses the resolved variable
                     ' size.
-                    readOk = AppContext.AppContext.Connections(0).ECTCommObj.SCO_ReadDataCAN(MelriZaCommonModule.IsGridVisible, App.DeviceStatus.CalibrationTools.CalibrationDescriptor, statusAddress, 1, bytesRead, staticTableValue, statusBuffer)
+                    readOk = AppContext.AppContext.Devices(0).ECTCommObj.SCO_ReadDataCAN(MelriZaCommonModule.IsGridVisible, App.DeviceStatus.CalibrationTools.CalibrationDescriptor, statusAddress, 1, bytesRead, staticTableValue, statusBuffer)
                     statusError = Not readOk
                 End If
                 ' Stays 0 when the version address did not resolve.

@@ -281,7 +281,7 @@ Module WorkspaceModule
         Next intCounter
 
         ' The schema is written with the data, and the text uses code page 1252.
-        AppContext.AppContext.DeviceCatalog.MyWriteXML_general(AppContext.AppContext.RemoteDevice, ds, sNomeFile, XmlWriteMode.WriteSchema, bGestito, 1252)
+        AppContext.AppContext.DeviceCatalog.MyWriteXML_general(AppContext.AppContext.RemoteDeviceManager, ds, sNomeFile, XmlWriteMode.WriteSchema, bGestito, 1252)
         ds.Dispose()
     End Sub
     ''' <summary>
@@ -562,7 +562,7 @@ Module WorkspaceModule
             End If
         Next intCounter
 
-        AppContext.AppContext.DeviceCatalog.MyWriteXML_general(AppContext.AppContext.RemoteDevice, ds, sNomeFile, XmlWriteMode.WriteSchema, bGestito, 1252)
+        AppContext.AppContext.DeviceCatalog.MyWriteXML_general(AppContext.AppContext.RemoteDeviceManager, ds, sNomeFile, XmlWriteMode.WriteSchema, bGestito, 1252)
         ds.Dispose()
         ' The return value is the same path that GetExportFilePath builds.
         BuildExportWorkspace = sNomeFile
@@ -610,7 +610,7 @@ Module WorkspaceModule
 
         ' Every table and column below is checked before use, so a file written with fewer tables
         ' or columns still loads what it has.
-        If AppContext.AppContext.DeviceCatalog.MyReadXML_general(AppContext.AppContext.RemoteDevice, AppContext.AppContext.DeviceKind, ds, sNomeFile, SuccessfulRead, dataCRCIsWrong) Then
+        If AppContext.AppContext.DeviceCatalog.MyReadXML_general(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.DeviceKind, ds, sNomeFile, SuccessfulRead, dataCRCIsWrong) Then
             Try
                 'XML OK
                 'Procedo con le letture
@@ -718,7 +718,7 @@ Module WorkspaceModule
                                     Dim ErrorMessages() As String = {sTempDisplayPath}
                                     ' A missing window file is reported with its resolved path,
                                     ' and loading continues with the next row.
-                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.DialogOwner, AppContext.AppContext.DialogLanguage, AppContext.AppContext.DialogTitle, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
+                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.MainForm, AppContext.AppContext.DialogLanguage, AppContext.AppContext.DialogTitle, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
 
                                 End If
 
@@ -775,7 +775,7 @@ Module WorkspaceModule
                                 Else
 
                                     Dim ErrorMessages() As String = {sTempDisplayPath}
-                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.DialogOwner, AppContext.AppContext.DialogLanguage, AppContext.AppContext.DialogTitle, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
+                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.MainForm, AppContext.AppContext.DialogLanguage, AppContext.AppContext.DialogTitle, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
 
                                 End If
 
@@ -906,7 +906,7 @@ Module WorkspaceModule
         '-------------------------
         Dim bSaved As Boolean
 
-        If AppContext.AppContext.DeviceCatalog.MyReadXML_general(AppContext.AppContext.RemoteDevice, AppContext.AppContext.DeviceKind, ds, sNomeFile, SuccessfulRead, dataCRCIsWrong) Then
+        If AppContext.AppContext.DeviceCatalog.MyReadXML_general(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.DeviceKind, ds, sNomeFile, SuccessfulRead, dataCRCIsWrong) Then
             'XML OK
             Try
                 'Procedo con le letture
@@ -921,11 +921,11 @@ Module WorkspaceModule
                                     ' in which pages have bars and layouts. It has to be set here,
                                     ' before the pages and windows below read it.
                                     bSaved = False
-                                    AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDevice, AppContext.AppContext.DeviceKind, ClientUtilityModule.LastDeviceName, "DockedTabs", "Enabled", "1", bSaved, False)
+                                    AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.DeviceKind, ClientUtilityModule.LastDeviceName, "DockedTabs", "Enabled", "1", bSaved, False)
                                     MelriZaCommonModule.LastErrorCode = 1
                                 Else
                                     bSaved = False
-                                    AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDevice, AppContext.AppContext.DeviceKind, ClientUtilityModule.LastDeviceName, "DockedTabs", "Enabled", "0", bSaved, False)
+                                    AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.DeviceKind, ClientUtilityModule.LastDeviceName, "DockedTabs", "Enabled", "0", bSaved, False)
                                     MelriZaCommonModule.LastErrorCode = 0
                                 End If
                             End If
@@ -1091,7 +1091,7 @@ Module WorkspaceModule
                                 Else
 
                                     Dim ErrorMessages() As String = {sTempDisplayPath}
-                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.DialogOwner, AppContext.AppContext.DialogLanguage, AppContext.AppContext.DialogTitle, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
+                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.MainForm, AppContext.AppContext.DialogLanguage, AppContext.AppContext.DialogTitle, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
 
                                 End If
 
@@ -1159,7 +1159,7 @@ Module WorkspaceModule
                                 Else
 
                                     Dim ErrorMessages() As String = {sTempDisplayPath}
-                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.DialogOwner, AppContext.AppContext.DialogLanguage, AppContext.AppContext.DialogTitle, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
+                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.MainForm, AppContext.AppContext.DialogLanguage, AppContext.AppContext.DialogTitle, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
 
                                 End If
 
@@ -1230,7 +1230,7 @@ Module WorkspaceModule
                                 Else
 
                                     Dim ErrorMessages() As String = {sTempDisplayPath}
-                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.DialogOwner, AppContext.AppContext.DialogLanguage, AppContext.AppContext.DialogTitle, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
+                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.MainForm, AppContext.AppContext.DialogLanguage, AppContext.AppContext.DialogTitle, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
 
                                 End If
 

@@ -14,7 +14,7 @@ Module EngineOnOffVersioning
         Dim m3SharedClass As DorroLio.EvmeLor = AppContext.AppContext.DeviceCatalog
         Dim mForm As System.Windows.Forms.Form = AppContext.AppContext.MDIParentForm()
         Dim RemDevInterf As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface = AppContext.AppContext.RemoteDeviceManagementXMLInterface()
-        Dim mVersionType As DorroLio.EvmeLor.AlterDeviceEnum = AppContext.AppContext.AlterDeviceScelto
+        Dim mVersionType As DorroLio.EvmeLor.AlterDeviceEnum = AppContext.AppContext.AlterDeviceMode
         Dim mDeviceFullName As String = CalibrationTools.CalibrationSourceGuid
         Dim version As Integer = 0
         Dim mDeviceExists As Boolean
@@ -162,7 +162,7 @@ Module EngineOnOffVersioning
                     Dim m3SharedClass As DorroLio.EvmeLor = AppContext.AppContext.DeviceCatalog
                     Dim mForm As System.Windows.Forms.Form = AppContext.AppContext.MDIParentForm()
                     Dim RemDevInterf As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface = AppContext.AppContext.RemoteDeviceManagementXMLInterface()
-                    Dim mVersionType As DorroLio.EvmeLor.AlterDeviceEnum = AppContext.AppContext.AlterDeviceScelto
+                    Dim mVersionType As DorroLio.EvmeLor.AlterDeviceEnum = AppContext.AppContext.AlterDeviceMode
                     Dim mDeviceFullName As String = CalibrationTools.CalibrationSourceGuid
                     Dim version As Integer = 0
                     Dim mDeviceExists As Boolean

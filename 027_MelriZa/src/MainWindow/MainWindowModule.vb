@@ -394,12 +394,12 @@ Module MainWindowModule
                 MainWindowModule.IsUpdating = False
                 AppContext.AppContext.PollingEnabled = False
                 PollingModule.WaitForPendingWorker()
-                If Not AppContext.AppContext.ServerNodes(0).Connected Then
-                    PollingModule.ConnectToServer(AppContext.AppContext.ServerNodes(0))
+                If Not AppContext.AppContext.Devices(0).Connected Then
+                    PollingModule.ConnectToServer(AppContext.AppContext.Devices(0))
                     CalibrationTools.ApplyLogoAndRefresh(True)
                     PollingModule.InitializeDevices()
                     CalibrationTools.NotifyLoadedDevices()
-                    If AppContext.AppContext.ServerNodes(0).Connected Then
+                    If AppContext.AppContext.Devices(0).Connected Then
                         MelriZaCommonModule.IsGridVisible = True
                         EditPermissions.SetReadOnly(False)
                         ' Restarting the beep clock means the first alarm beep in
@@ -418,13 +418,13 @@ Module MainWindowModule
                 MainWindowModule.IsUpdating = False
                 AppContext.AppContext.PollingEnabled = False
                 PollingModule.WaitForPendingWorker()
-                If Not AppContext.AppContext.ServerNodes(0).Connected Then
+                If Not AppContext.AppContext.Devices(0).Connected Then
                     ' Sleeps one second after every failed attempt, the 30th included. When the
                     ' server never answers, the UI thread is blocked for at least 30 seconds plus
                     ' the time of the connect calls.
                     For retryCount As Integer = 1 To 30
-                        PollingModule.ConnectToServer(AppContext.AppContext.ServerNodes(0))
-                        If AppContext.AppContext.ServerNodes(0).Connected Then
+                        PollingModule.ConnectToServer(AppContext.AppContext.Devices(0))
+                        If AppContext.AppContext.Devices(0).Connected Then
                             Exit For
                         End If
                         System.Threading.Thread.Sleep(1000)
@@ -434,7 +434,7 @@ Module MainWindowModule
                     CalibrationTools.ApplyLogoAndRefresh(True)
                     PollingModule.InitializeDevices()
                     CalibrationTools.NotifyLoadedDevices()
-                    If AppContext.AppContext.ServerNodes(0).Connected Then
+                    If AppContext.AppContext.Devices(0).Connected Then
                         MelriZaCommonModule.IsGridVisible = True
                         EditPermissions.SetReadOnly(False)
                         AppContext.AppContext.LastBeepTick = System.Environment.TickCount
@@ -448,7 +448,7 @@ Module MainWindowModule
                 MelriZaCommonModule.LeftBound = 0
                 AppContext.AppContext.PollingEnabled = False
                 PollingModule.WaitForPendingWorker()
-                If AppContext.AppContext.ServerNodes(0).Connected Then
+                If AppContext.AppContext.Devices(0).Connected Then
                     ' Order matters here. Communication is stopped first, and one forced poll tick
                     ' runs with ForceRefresh set. Only after that are the device data, layouts,
                     ' potentiometer tables and calibration arrays cleared.
@@ -977,7 +977,7 @@ Module MainWindowModule
         AppContext.AppContext.RemotingHost.EndRemoting()
         AppContext.AppContext.RemotingHost.Dispose()
 
-        AppContext.AppContext.ServerNodes(0).ECTCommObj.Dispose()
+        AppContext.AppContext.Devices(0).ECTCommObj.Dispose()
 
         AppContext.AppContext.ModalDialogForm.Dispose()
 
@@ -1257,7 +1257,7 @@ Module MainWindowModule
         ' Asks again until the name passes TabNameIsOK and no existing tab has that name; an empty
         ' name or a skip ends without adding a tab.
         Do
-            strname = MessageBoxHelper.ShowInputDialog(AppContext.AppContext.DialogOwner, AppContext.AppContext.PrimaryDialogResource, AppContext.AppContext.SecondaryDialogResource, MelriZaCommonModule.OperatorName, 6, dta, "", "", skipflag, False)
+            strname = MessageBoxHelper.ShowInputDialog(AppContext.AppContext.MainForm, AppContext.AppContext.PrimaryDialogResource, AppContext.AppContext.SecondaryDialogResource, MelriZaCommonModule.OperatorName, 6, dta, "", "", skipflag, False)
             If strname = "" Or skipflag = True Then
                 Exit Sub
             End If
@@ -1341,7 +1341,7 @@ Module MainWindowModule
         Dim myuctc As UserControlTabContainer = CalibrationTools.FindPageByKey(mySender.Name)
         Dim dta() As String = {}
         Dim skipflag As Boolean
-        Dim strname As String = MessageBoxHelper.ShowInputDialog(AppContext.AppContext.DialogOwner, AppContext.AppContext.PrimaryDialogResource, AppContext.AppContext.SecondaryDialogResource, MelriZaCommonModule.OperatorName, 7, dta, mySender.Name, "", skipflag, False)
+        Dim strname As String = MessageBoxHelper.ShowInputDialog(AppContext.AppContext.MainForm, AppContext.AppContext.PrimaryDialogResource, AppContext.AppContext.SecondaryDialogResource, MelriZaCommonModule.OperatorName, 7, dta, mySender.Name, "", skipflag, False)
         If FileModule.TabNameIsOK(strname) And skipflag = False And strname <> "" Then
 
             mySender.Text = strname
@@ -1680,7 +1680,7 @@ Module MainWindowModule
 
             dta = {textdev}
 
-            Call MessageBoxHelper.ShowMessageDialog(AppContext.AppContext.DialogOwner, AppContext.AppContext.PrimaryDialogResource, AppContext.AppContext.SecondaryDialogResource, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 146, dta)
+            Call MessageBoxHelper.ShowMessageDialog(AppContext.AppContext.MainForm, AppContext.AppContext.PrimaryDialogResource, AppContext.AppContext.SecondaryDialogResource, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 146, dta)
         End If
 
     End Sub

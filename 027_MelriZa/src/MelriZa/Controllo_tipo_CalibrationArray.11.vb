@@ -213,7 +213,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 0, _
                 MelriZaCommonModule.FormStates(local_controller).Base, _
                 local_modified_bytes, _
-                AppContext.AppContext.MainProtocolArray(0).ECTCommObj, _
+                AppContext.AppContext.Devices(0).ECTCommObj, _
                 AppContext.AppContext.DeviceCatalog, _
                 Me, _
                 mObjectDescriptor, _
@@ -224,7 +224,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 mArrayContent, _
                 debug_matrix, _
                 local_localupdategrid, _
-                AppContext.AppContext.MainProtocolArray(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(local_controller).Base.Devicename).LSBMSB, _
+                AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(local_controller).Base.Devicename).LSBMSB, _
                 PendingCount, _
                 HeaderHeight, _
                 GetRowCount2(), _

@@ -374,7 +374,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                                                                     0,
                                                                     MelriZaCommonModule.FormStates(finestra).Base,
                                                                     infosbyte,
-                                                                    AppContext.AppContext.Connections(0).ECTCommObj,
+                                                                    AppContext.AppContext.Devices(0).ECTCommObj,
                                                                     AppContext.AppContext.DeviceCatalog,
                                                                     Me,
                                                                     Me.tipo_oggetto_descrittore,
@@ -385,7 +385,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                                                                     Me.DevVar,
                                                                     Tabella0Based,
                                                                     perchd,
-                                                                    AppContext.AppContext.Connections(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(finestra).Base.Devicename).LSBMSB,
+                                                                    AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(finestra).Base.Devicename).LSBMSB,
                                                                     Me.PendingCount,
                                                                     Me.HeaderHeight,
                                                                     Me.GetRowCount2(),
@@ -398,7 +398,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                                                                        )
 
                     If AppContext.AppContext.GridFilterService.Grid_key_filter(
-                                                                               AppContext.AppContext.OwnerForm,
+                                                                               AppContext.AppContext.MainForm,
                                                                                Me.IsDirty,
                                                                                4,
                                                                                BP2inizialeV3,

@@ -394,9 +394,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
             changed_array = _dataModified
 
             AppContext.AppContext.GridFilterService.InizializzaDati(0, FormStates(_currentIndex).Base, _
-                                                                      ArrayOfModifiedBytes, AppContext.AppContext.DeviceManager(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, oggettoInModifica, AppContext.AppContext.CurrentLanguageStoreName, _
+                                                                      ArrayOfModifiedBytes, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, oggettoInModifica, AppContext.AppContext.CurrentLanguageStoreName, _
                                                                       AppContext.AppContext.CurrentLanguageIndex, OperatorName, CInt(ThresholdLevel), vettore_convertito_Vis, vettore_taratura_convertito, _
-                                                                      changed_array, AppContext.AppContext.DeviceManager(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, _
+                                                                      changed_array, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, _
                                                                       HeaderHeight, GetRowCount2(), GetColumnCount2(), oggettoInModifica.Bp2Count, oggettoInModifica.Bp1Count, IsRefreshing, NextIndex, FormStates(_currentIndex).CalibrazionePassaggio)
 
             AppContext.AppContext.GridFilterService.Annulla_modifiche_ARRAY()

@@ -70,7 +70,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
             ' InizializzaDati must run before Vettore_immutato and the device write, which work on
             ' the data loaded here.
-            AppContext.AppContext.GridFilterService.InizializzaDati(0, MelriZaCommonModule.FormStates(_currentIndex).Base, vettoreModifiche, AppContext.AppContext.CommChannels(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, _descriptor, AppContext.AppContext.EditorSettings, AppContext.AppContext.ViewSettings, MelriZaCommonModule.OperatorName, MelriZaCommonModule.ThresholdLevel, _arrayContent, tabellaOUT, BooleanaModificaPC, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, Me.GetRowCount2(), Me.GetColumnCount2(), _descriptor.Bp2Count, _descriptor.Bp1Count, IsRefreshing, MelriZaCommonModule.NextIndex, MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio)
+            AppContext.AppContext.GridFilterService.InizializzaDati(0, MelriZaCommonModule.FormStates(_currentIndex).Base, vettoreModifiche, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, _descriptor, AppContext.AppContext.EditorSettings, AppContext.AppContext.ViewSettings, MelriZaCommonModule.OperatorName, MelriZaCommonModule.ThresholdLevel, _arrayContent, tabellaOUT, BooleanaModificaPC, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, Me.GetRowCount2(), Me.GetColumnCount2(), _descriptor.Bp2Count, _descriptor.Bp1Count, IsRefreshing, MelriZaCommonModule.NextIndex, MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio)
             Dim OperazioniSuSpecificheParti As Boolean = False
 
 
@@ -248,7 +248,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                         BooleanaModificaPC = _dataModified
 
 
-                        AppContext.AppContext.GridFilterService.InizializzaDati(0, MelriZaCommonModule.FormStates(_currentIndex).Base, vettoreModifiche, AppContext.AppContext.CommChannels(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, _descriptor, AppContext.AppContext.EditorSettings, AppContext.AppContext.ViewSettings, MelriZaCommonModule.OperatorName, MelriZaCommonModule.ThresholdLevel, _arrayContent, tabellaOUT, BooleanaModificaPC, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, Me.GetRowCount2(), Me.GetColumnCount2(), _descriptor.Bp2Count, _descriptor.Bp1Count, IsRefreshing, MelriZaCommonModule.NextIndex, MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio)
+                        AppContext.AppContext.GridFilterService.InizializzaDati(0, MelriZaCommonModule.FormStates(_currentIndex).Base, vettoreModifiche, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, _descriptor, AppContext.AppContext.EditorSettings, AppContext.AppContext.ViewSettings, MelriZaCommonModule.OperatorName, MelriZaCommonModule.ThresholdLevel, _arrayContent, tabellaOUT, BooleanaModificaPC, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, Me.GetRowCount2(), Me.GetColumnCount2(), _descriptor.Bp2Count, _descriptor.Bp1Count, IsRefreshing, MelriZaCommonModule.NextIndex, MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio)
 
 
                         ' Data are read back and DopoModificaSu_Grid_New runs only when the filter
@@ -312,7 +312,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
         ' A horizontal split is stored as Vertical = "0". The click handler below stores "1",
         ' matching Chart3DVertical.
-        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "Editor_3DChart_Alignment", "Vertical", "0", False, False)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Editor_3DChart_Alignment", "Vertical", "0", False, False)
 
     End Sub
 
@@ -322,7 +322,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         AppContext.AppContext.Chart3DVertical = True
         Call RegolaSplitteDistance3d()
 
-        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "Editor_3DChart_Alignment", "Vertical", "1", False, False)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Editor_3DChart_Alignment", "Vertical", "1", False, False)
 
     End Sub
 
@@ -338,7 +338,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         ' open.
         AppContext.AppContext.DeviceCatalog.Salva_Settaggi(
             AppContext.AppContext.RemoteDeviceManager,
-            AppContext.AppContext.AlterDevice,
+            AppContext.AppContext.AlterDeviceMode,
             ClientHelpers.ClientUtilityModule.LastDeviceName,
             "Editor",
             "EditOptionsVisible",
@@ -556,7 +556,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         Try
 
             ' If loading fails the state stays 0 and the options start collapsed.
-            stato_istituzionale = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "Editor", "EditOptionsVisible", False)
+            stato_istituzionale = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Editor", "EditOptionsVisible", False)
 
         Catch ex As Exception
             SuperDebugPrint(ex.Message)

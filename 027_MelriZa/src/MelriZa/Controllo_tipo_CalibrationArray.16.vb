@@ -186,7 +186,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
             Dim tmp_limitsverifica As TalvaLor.ECTLimitsClass
             ' Only the first communication device is used.
-            tmp_limitsverifica = New TalvaLor.ECTLimitsClass(AppContext.AppContext.CommDevices(0).ECTCommObj, AppContext.AppContext.CommPortEnable, AppContext.AppContext.NoDBConn, AppContext.AppContext.MainFmt, AppContext.AppContext.MainExc, MelriZaCommonModule.OperatorName)
+            tmp_limitsverifica = New TalvaLor.ECTLimitsClass(AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.CommPortEnable, AppContext.AppContext.NoDBConn, AppContext.AppContext.MainFmt, AppContext.AppContext.MainExc, MelriZaCommonModule.OperatorName)
 
             If tmp_limitsverifica.Leggi_limiti_on_line(CType(AppContext.AppContext.FORM_CALIBRATION_READ, Form).Text, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), ownerform, AppContext.AppContext.NoDBConn, AppContext.AppContext.SystemSN, contro.DbMisCompleto_get(), MelriZaCommonModule.FormStates(_currentIndex).Base.Descriptor.Trim(), MelriZaCommonModule.FormStates(_currentIndex).Base.DescriptorCategory, _calibrationValues) Then
 

@@ -165,10 +165,10 @@ Partial Public Class Controllo_tipo_CalibrationArray
         ' If the grid is hidden, the server is unreachable or the start address is invalid, the
         ' function exits with False and the state stays at WAIT_NUM_COL_GRIDS.
         If Stability = ECTConst.ArrayStabilitylevels.WAIT_NUM_COL_GRIDS And FormStates(_currentIndex).Base.IndirizzoAssolutoInizioTabSelezionata.IsOK Then
-            If IsGridVisible And AppContext.AppContext.Controllers(0).ECTCommObj.SCO_ServerIsAccessible() Then
-                AppContext.AppContext.Controllers(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).StaticTableStartAddress = AppContext.AppContext.Controllers(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(IsGridVisible, FormStates(_currentIndex).Base.Devicename, True, True)
+            If IsGridVisible And AppContext.AppContext.Devices(0).ECTCommObj.SCO_ServerIsAccessible() Then
+                AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).StaticTableStartAddress = AppContext.AppContext.Devices(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(IsGridVisible, FormStates(_currentIndex).Base.Devicename, True, True)
 
-                If AppContext.AppContext.Controllers(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).StaticTableStartAddress.IsOK Then
+                If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).StaticTableStartAddress.IsOK Then
                     Dim bk As Boolean
                     Dim bl As Integer
                     Dim bm() As Byte
@@ -201,9 +201,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
                         Array.Copy(bm, 1, Tabella_array_valori, 0, ThresholdHigh)
                         App.DeviceStatus.CalibrationTools.FindControlByKey(CtrlWinKey, False).SettaLetturaContinua()
                         Stability = ECTConst.ArrayStabilitylevels.RUNNING
-                        AppContext.AppContext.Controllers(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).DevIDVar_AllMyChannelsAreWorking = True
+                        AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).DevIDVar_AllMyChannelsAreWorking = True
                     Else
-                        AppContext.AppContext.Controllers(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).DevIDVar_AllMyChannelsAreWorking = False
+                        AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).DevIDVar_AllMyChannelsAreWorking = False
                         AppContext.AppContext.PollingEnabled = bk
                         Exit Function
                     End If
@@ -214,9 +214,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
                             Array.Copy(br, 1, Tabella_array_bp1, 0, ScrollOffset)
                             App.DeviceStatus.CalibrationTools.FindControlByKey(CtrlWinKey, False).SettaLetturaContinua()
                             Stability = ECTConst.ArrayStabilitylevels.RUNNING
-                            AppContext.AppContext.Controllers(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).DevIDVar_AllMyChannelsAreWorking = True
+                            AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).DevIDVar_AllMyChannelsAreWorking = True
                         Else
-                            AppContext.AppContext.Controllers(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).DevIDVar_AllMyChannelsAreWorking = False
+                            AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).DevIDVar_AllMyChannelsAreWorking = False
                             AppContext.AppContext.PollingEnabled = bk
                             Exit Function
                         End If
@@ -227,9 +227,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
                                 Array.Copy(bu, 1, Tabella_array_bp2, 0, MarkerCount)
                                 App.DeviceStatus.CalibrationTools.FindControlByKey(CtrlWinKey, False).SettaLetturaContinua()
                                 Stability = ECTConst.ArrayStabilitylevels.RUNNING
-                                AppContext.AppContext.Controllers(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).DevIDVar_AllMyChannelsAreWorking = True
+                                AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).DevIDVar_AllMyChannelsAreWorking = True
                             Else
-                                AppContext.AppContext.Controllers(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).DevIDVar_AllMyChannelsAreWorking = False
+                                AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).DevIDVar_AllMyChannelsAreWorking = False
                                 AppContext.AppContext.PollingEnabled = bk
                                 Exit Function
                             End If
@@ -248,7 +248,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                     AppContext.AppContext.PollingEnabled = bk
                 Else
-                    AppContext.AppContext.Controllers(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).DevIDVar_AllMyChannelsAreWorking = False
+                    AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).DevIDVar_AllMyChannelsAreWorking = False
                     Exit Function
                 End If
             Else
@@ -370,7 +370,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                         If Not FormStates(_currentIndex).VirtualBP Then
                             ' The byte offset is the index times the first-axis element size. With
                             ' 2-byte elements, k = 3 starts at byte 6.
-                            ApplicationRuntime.PollingModule.TryDecodeBytes(AppContext.AppContext.Controllers(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).LSBMSB, DialogService.MessageBoxHelper.GetVariableSize(FormStates(_currentIndex).CalibrationArrayElementBp1DataRow), k * DialogService.MessageBoxHelper.GetVariableSize(FormStates(_currentIndex).CalibrationArrayElementBp1DataRow), s, Tabella_array_bp1)
+                            ApplicationRuntime.PollingModule.TryDecodeBytes(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).LSBMSB, DialogService.MessageBoxHelper.GetVariableSize(FormStates(_currentIndex).CalibrationArrayElementBp1DataRow), k * DialogService.MessageBoxHelper.GetVariableSize(FormStates(_currentIndex).CalibrationArrayElementBp1DataRow), s, Tabella_array_bp1)
                             x = vbpo_Scaling1.Bintoing_X(s, SplitterDistance, IsHighlighted)
                         Else
                             ' Virtual breakpoints are simply numbered from 1.
@@ -401,7 +401,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                         For k = 0 To ViewportWidth - 1 Step 1
 
                             If Not FormStates(_currentIndex).VirtualBP Then
-                                ApplicationRuntime.PollingModule.TryDecodeBytes(AppContext.AppContext.Controllers(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).LSBMSB, DialogService.MessageBoxHelper.GetVariableSize(FormStates(_currentIndex).CalibrationArrayElementBp2DataRow), (riga_bp1 + k) * DialogService.MessageBoxHelper.GetVariableSize(FormStates(_currentIndex).CalibrationArrayElementBp2DataRow), s, Tabella_array_bp2)
+                                ApplicationRuntime.PollingModule.TryDecodeBytes(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).LSBMSB, DialogService.MessageBoxHelper.GetVariableSize(FormStates(_currentIndex).CalibrationArrayElementBp2DataRow), (riga_bp1 + k) * DialogService.MessageBoxHelper.GetVariableSize(FormStates(_currentIndex).CalibrationArrayElementBp2DataRow), s, Tabella_array_bp2)
                                 x = vbpo_Scaling2.Bintoing_X(s, CursorColumn, IsCursorVisible)
                             Else
                                 x = k + 1
@@ -489,7 +489,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                         posizione = riga_bp1
                         posizione = posizione + ((k - 1) * num_BP_2_step)
                         posizione = posizione + (j - 1)
-                        ApplicationRuntime.PollingModule.TryDecodeBytes(AppContext.AppContext.Controllers(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).LSBMSB, DialogService.MessageBoxHelper.GetVariableSize(tabella_array_valori_Drow), posizione * DialogService.MessageBoxHelper.GetVariableSize(tabella_array_valori_Drow), s, Tabella_array_valori)
+                        ApplicationRuntime.PollingModule.TryDecodeBytes(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).LSBMSB, DialogService.MessageBoxHelper.GetVariableSize(tabella_array_valori_Drow), posizione * DialogService.MessageBoxHelper.GetVariableSize(tabella_array_valori_Drow), s, Tabella_array_valori)
                         x = gestore_scaling_tabV.Bintoing_X(s, RefreshInterval, IsAutoScroll)
                         UpdateCalibrationCell(k, j, x)
 
@@ -621,10 +621,10 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 If FormStates(_currentIndex).GridTotRows > 1 Then
                     reference_baskup = CStr(FormStates(_currentIndex).CalibrationArrayElementBp2DataRow.Item(FormStates(_currentIndex).CalibrationArrayElementBp2Prefix & "ReferenceChannel"))
 
-                    FormStates(_currentIndex).ReferenceChannel_BP1 = New OnTheFlyChannel(AppContext.AppContext.Controllers(0).ECTCommObj)
-                    FormStates(_currentIndex).ReferenceChannel_BP2 = New OnTheFlyChannel(AppContext.AppContext.Controllers(0).ECTCommObj)
+                    FormStates(_currentIndex).ReferenceChannel_BP1 = New OnTheFlyChannel(AppContext.AppContext.Devices(0).ECTCommObj)
+                    FormStates(_currentIndex).ReferenceChannel_BP2 = New OnTheFlyChannel(AppContext.AppContext.Devices(0).ECTCommObj)
 
-                    If AppContext.AppContext.Controllers(0).ECTCommObj.StoElfNameValidoRigido(FormStates(_currentIndex).Base.Devicename, Wk) And AppContext.AppContext.Controllers(0).ECTCommObj.StoElfNameValidoRigido(FormStates(_currentIndex).Base.Devicename, reference_baskup) Then
+                    If AppContext.AppContext.Devices(0).ECTCommObj.StoElfNameValidoRigido(FormStates(_currentIndex).Base.Devicename, Wk) And AppContext.AppContext.Devices(0).ECTCommObj.StoElfNameValidoRigido(FormStates(_currentIndex).Base.Devicename, reference_baskup) Then
                         animation_referenceOK = True
                         SetAnimationVisible(True)
                         SetAnimationRequested(animation_requested)
@@ -645,12 +645,12 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 Else
                     ' In a one-axis table ReferenceChannel_BP1 is replaced only after Wk
                     ' validates. ReferenceChannel_BP2 is cleared only if setCurrentDtb succeeds.
-                    If AppContext.AppContext.Controllers(0).ECTCommObj.StoElfNameValidoRigido(FormStates(_currentIndex).Base.Devicename, Wk) Then
+                    If AppContext.AppContext.Devices(0).ECTCommObj.StoElfNameValidoRigido(FormStates(_currentIndex).Base.Devicename, Wk) Then
                         animation_referenceOK = True
                         SetAnimationVisible(True)
                         SetAnimationRequested(animation_requested)
 
-                        FormStates(_currentIndex).ReferenceChannel_BP1 = New OnTheFlyChannel(AppContext.AppContext.Controllers(0).ECTCommObj)
+                        FormStates(_currentIndex).ReferenceChannel_BP1 = New OnTheFlyChannel(AppContext.AppContext.Devices(0).ECTCommObj)
                         If FormStates(_currentIndex).setCurrentDtb(AppContext.AppContext.DeviceDataset, AppContext.AppContext.NoIdentity, FormStates(_currentIndex).Base.DeviceCompleFileName_full, AppContext.AppContext.DeviceCatalog) Then
                             FormStates(_currentIndex).ReferenceChannel_BP1.InitAsChannel(Wk, FormStates(_currentIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(FormStates(_currentIndex).update_controllo_da_vettore_DbDeviceDiverso.FullPathDatabaseName), FormStates(_currentIndex).Base.ElfOriented, IsGridVisible)
 

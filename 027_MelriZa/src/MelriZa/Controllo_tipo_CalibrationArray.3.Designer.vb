@@ -153,7 +153,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
 
         If Not W7kHE9rWcbWLx9JQ3mTM.oGestione.FormStates(_currentIndex).VirtualBP Then
-            W7kHE9rWcbWLx9JQ3mTM.oGestione.FormStates(_currentIndex).ReferenceChannelGraph = New OnTheFlyChannel(AppContext.AppContext.oDispositivoDCCollection(0).ECTCommObj)
+            W7kHE9rWcbWLx9JQ3mTM.oGestione.FormStates(_currentIndex).ReferenceChannelGraph = New OnTheFlyChannel(AppContext.AppContext.Devices(0).ECTCommObj)
             W7kHE9rWcbWLx9JQ3mTM.oGestione.FormStates(_currentIndex).ReferenceChannelGraph.InitAsChannel("", Nothing, "", False, False)
         End If
 
@@ -164,14 +164,14 @@ Partial Public Class Controllo_tipo_CalibrationArray
         MenuChecks.MenuItemChecks.AttivaButton(ToolStripVettore.Items("BUTTON10"))
 
 
-        Dim Editor_Dynamic_Point As String = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.oRemoteDMS, AppContext.AppContext.oEditorType, ClientHelpers.ClientUtilityModule.LastDeviceName, "Editor_Dynamic_Edit_Point", "Enabled", False)
+        Dim Editor_Dynamic_Point As String = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Editor_Dynamic_Edit_Point", "Enabled", False)
         If Editor_Dynamic_Point = "1" Or Editor_Dynamic_Point = "-1" Then
             W7kHE9rWcbWLx9JQ3mTM.oGestione.PreviousIndex = 1
         ElseIf Editor_Dynamic_Point = "0" Then
             W7kHE9rWcbWLx9JQ3mTM.oGestione.PreviousIndex = 0
         Else
             W7kHE9rWcbWLx9JQ3mTM.oGestione.PreviousIndex = 0
-            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.oRemoteDMS, AppContext.AppContext.oEditorType, ClientHelpers.ClientUtilityModule.LastDeviceName, "Editor_Dynamic_Edit_Point", "Enabled", "0", False, False)
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Editor_Dynamic_Edit_Point", "Enabled", "0", False, False)
         End If
 
 

@@ -113,7 +113,7 @@ Namespace MelriZa
         If (MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannel_BP1 IsNot Nothing) Then
             ' The new channel is replaced at once by the BP1 clone; this runs only when
             ' ReferenceChannel_BP1 exists.
-            MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannelGraph = New OnTheFlyChannel(Global.AppContext.AppContext.Commesse(0).ECTCommObj)
+            MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannelGraph = New OnTheFlyChannel(Global.AppContext.AppContext.Devices(0).ECTCommObj)
             MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannelGraph =
                 MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannel_BP1.Clone
         End If
@@ -191,7 +191,7 @@ Namespace MelriZa
             ' The histogram takes its reference from BP1 and the multi-axis chart from BP2. With
             ' VirtualBP set, the existing ReferenceChannelGraph is kept.
             If MelriZaCommonModule.FormStates(_currentIndex).VirtualBP = False Then
-                MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannelGraph = New OnTheFlyChannel(Global.AppContext.AppContext.Commesse(0).ECTCommObj)
+                MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannelGraph = New OnTheFlyChannel(Global.AppContext.AppContext.Devices(0).ECTCommObj)
                 MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannelGraph =
                     MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannel_BP1.Clone
             End If
@@ -264,7 +264,7 @@ Namespace MelriZa
         If Not Is2dChartVisible() Or mycentralina.TwoDChartType <> ChartType.PlotMultiAxis Then
             mycentralina.TwoDChartType = ChartType.PlotMultiAxis
             If MelriZaCommonModule.FormStates(_currentIndex).VirtualBP = False Then
-                MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannelGraph = New OnTheFlyChannel(Global.AppContext.AppContext.Commesse(0).ECTCommObj)
+                MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannelGraph = New OnTheFlyChannel(Global.AppContext.AppContext.Devices(0).ECTCommObj)
                 MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannelGraph =
                     MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannel_BP2.Clone
             End If

@@ -330,7 +330,7 @@ Public Class LogClass
                 finalMDFFileName = percorso_eccezione & "\" & mdfLogName
             End If
         Else
-            percorso_cartella_target = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, SezioneLog, "Directory", False)
+            percorso_cartella_target = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, SezioneLog, "Directory", False)
             If System.IO.Directory.Exists(percorso_cartella_target) Then
                 percorso_eccezione = percorso_cartella_target
             End If
@@ -356,21 +356,21 @@ Public Class LogClass
             'SAVE ASK!!
             If CustomLogFileName And Not MidSave And Not Splitted And Not GetFreezeRayStatus() Then
                 If logETL And Not MidSave Then
-                    If Not SalvaFile(AppContext.AppContext.OwnerWindow, finalETLFileName, AppContext.AppContext.GetCaptionString("CmdOpenFile", "SAVE_LOG_TITLE", Nothing), ETLLOGNAME, "ETL", "", percorso_eccezione, True) Then
+                    If Not SalvaFile(AppContext.AppContext.MainForm, finalETLFileName, AppContext.AppContext.GetCaptionString("CmdOpenFile", "SAVE_LOG_TITLE", Nothing), ETLLOGNAME, "ETL", "", percorso_eccezione, True) Then
                         finalETLFileName = ""
                         ETLLOGNAME = ""
                     End If
                 End If
 
                 If logEBL Then
-                    If Not SalvaFile(AppContext.AppContext.OwnerWindow, finalEBLFileName, AppContext.AppContext.GetCaptionString("CmdOpenFile", "SAVE_LOG_TITLE", Nothing), EBLLOGNAME, "EBL", "", percorso_eccezione, True) Then
+                    If Not SalvaFile(AppContext.AppContext.MainForm, finalEBLFileName, AppContext.AppContext.GetCaptionString("CmdOpenFile", "SAVE_LOG_TITLE", Nothing), EBLLOGNAME, "EBL", "", percorso_eccezione, True) Then
                         finalEBLFileName = ""
                         EBLLOGNAME = ""
                     End If
                 End If
 
                 If logMDF And Not MidSave Then
-                    If Not SalvaFile(AppContext.AppContext.OwnerWindow, finalMDFFileName, AppContext.AppContext.GetCaptionString("CmdOpenFile", "SAVE_LOG_TITLE", Nothing), mdfLogName, MDFEXTENSION, "", percorso_eccezione, True) Then
+                    If Not SalvaFile(AppContext.AppContext.MainForm, finalMDFFileName, AppContext.AppContext.GetCaptionString("CmdOpenFile", "SAVE_LOG_TITLE", Nothing), mdfLogName, MDFEXTENSION, "", percorso_eccezione, True) Then
                         finalMDFFileName = ""
                         mdfLogName = ""
                     End If
@@ -389,7 +389,7 @@ Public Class LogClass
                     ' Only a final, unsplit save remembers the folder, both in the device settings
                     ' under SezioneLog and in the registry.
                     If Not MidSave And Not Splitted Then
-                        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, SezioneLog, "Directory", FileModule.GetPath(finalETLFileName), False, False)
+                        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, SezioneLog, "Directory", FileModule.GetPath(finalETLFileName), False, False)
                         Try
                             CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("LogDirectory", FileModule.GetPath(finalETLFileName))
                         Catch ex As Exception
@@ -483,7 +483,7 @@ Public Class LogClass
 
                     Case LogModeEnum.MANUAL
                         If Not MidSave And Not Splitted Then
-                            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "ManualLog", "Directory", FileModule.GetPath(finalEBLFileName), False, False)
+                            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "ManualLog", "Directory", FileModule.GetPath(finalEBLFileName), False, False)
                             Try
                                 CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("ManualLogDirectory", FileModule.GetPath(finalEBLFileName))
                             Catch ex As Exception
@@ -492,7 +492,7 @@ Public Class LogClass
                         End If
                     Case LogModeEnum.FIXEDAREA
                         If Not MidSave And Not Splitted Then
-                            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "BackGroundLog", "Directory", FileModule.GetPath(finalEBLFileName), False, False)
+                            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "BackGroundLog", "Directory", FileModule.GetPath(finalEBLFileName), False, False)
                             Try
                                 CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("BackGroundLogDirectory", FileModule.GetPath(finalEBLFileName))
                             Catch ex As Exception
@@ -501,7 +501,7 @@ Public Class LogClass
                         End If
                     Case Else
                         If Not MidSave And Not Splitted Then
-                            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "Directory", FileModule.GetPath(finalEBLFileName), False, False)
+                            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "Directory", FileModule.GetPath(finalEBLFileName), False, False)
                             Try
                                 CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("LogDirectory", FileModule.GetPath(finalEBLFileName))
                             Catch ex As Exception
@@ -550,7 +550,7 @@ Public Class LogClass
                 Case LogModeEnum.STRIPCHARTSNAPSHOT
                 Case LogModeEnum.MANUAL
                     If Not MidSave And Not Splitted Then
-                        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "ManualLog", "Directory", FileModule.GetPath(finalMDFFileName), False, False)
+                        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "ManualLog", "Directory", FileModule.GetPath(finalMDFFileName), False, False)
                         Try
                             CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("ManualLogDirectory", FileModule.GetPath(finalMDFFileName))
                         Catch ex As Exception
@@ -559,7 +559,7 @@ Public Class LogClass
                     End If
                 Case LogModeEnum.FIXEDAREA
                     If Not MidSave And Not Splitted Then
-                        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "BackGroundLog", "Directory", FileModule.GetPath(finalMDFFileName), False, False)
+                        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "BackGroundLog", "Directory", FileModule.GetPath(finalMDFFileName), False, False)
                         Try
                             CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("BackGroundLogDirectory", FileModule.GetPath(finalMDFFileName))
                         Catch ex As Exception
@@ -568,7 +568,7 @@ Public Class LogClass
                     End If
                 Case Else
                     If Not MidSave And Not Splitted Then
-                        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "Directory", FileModule.GetPath(finalMDFFileName), False, False)
+                        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "Directory", FileModule.GetPath(finalMDFFileName), False, False)
                         Try
                             CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("LogDirectory", FileModule.GetPath(finalMDFFileName))
                         Catch ex As Exception
@@ -772,12 +772,12 @@ Public Class LogClass
 
         Select Case MYLOGMODE
             Case LogModeEnum.GENERAL
-                AppContext.AppContext.MainWindowForm.SBL_LogGeneraleInfo.Text = ""
-                AppContext.AppContext.MainWindowForm.SBL_LogGeneraleInfo.Visible = False
+                AppContext.AppContext.MainForm.SBL_LogGeneraleInfo.Text = ""
+                AppContext.AppContext.MainForm.SBL_LogGeneraleInfo.Visible = False
                 ApplicationState.LogService.RefreshLogIndicators()
             Case LogModeEnum.MANUAL
-                AppContext.AppContext.MainWindowForm.SBL_LogManualeInfo.Text = ""
-                AppContext.AppContext.MainWindowForm.SBL_LogManualeInfo.Visible = False
+                AppContext.AppContext.MainForm.SBL_LogManualeInfo.Text = ""
+                AppContext.AppContext.MainForm.SBL_LogManualeInfo.Visible = False
                 ApplicationState.LogService.RefreshLogIndicators()
         End Select
 
@@ -977,12 +977,12 @@ Public Class LogClass
         ' If the trigger channels cannot be resolved, the trigger is switched off on the object
         ' itself.
         If triggerModeLogging.Enabled Then
-            If Not triggerModeLogging.GetChannelList(AppContext.AppContext.OwnerWindow, True, AppContext.AppContext.AlterDevice) Then
+            If Not triggerModeLogging.GetChannelList(AppContext.AppContext.MainForm, True, AppContext.AppContext.AlterDeviceMode) Then
                 triggerModeLogging.Enabled = False
             End If
         End If
         If triggerModeAlternativeInterval.Enabled Then
-            If Not triggerModeAlternativeInterval.GetChannelList(AppContext.AppContext.OwnerWindow, True, AppContext.AppContext.AlterDevice) Then
+            If Not triggerModeAlternativeInterval.GetChannelList(AppContext.AppContext.MainForm, True, AppContext.AppContext.AlterDeviceMode) Then
                 triggerModeAlternativeInterval.Enabled = False
             End If
         End If
@@ -1568,7 +1568,7 @@ Public Class LogClass
                                 ' Semicolons separate columns, so they are replaced inside names.
                                 SostituisciStringa(nomeCanale, ";", SemicolonReplacement)
                                 intestazioneRiga = intestazioneRiga & nomeCanale & " ; "
-                                idcanRiga = idcanRiga & Trim(Str(AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(cx.DbMisBasePuro_get()).AskBaseCANId_Application_IDEFI)) & " ; "
+                                idcanRiga = idcanRiga & Trim(Str(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(cx.DbMisBasePuro_get()).AskBaseCANId_Application_IDEFI)) & " ; "
                                 ' Units are written only when UMisEn is set; otherwise an empty
                                 ' cell keeps the columns aligned.
                                 If cx.UMisEn <> 0 Then
@@ -1750,7 +1750,7 @@ Public Class LogClass
                                 riga("Size") = dimensione
                                 riga("Minimum") = minimo
                                 riga("Maximum") = massimo
-                                riga("EFIID") = AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(cx.DbMisBasePuro_get()).AskBaseCANId_Application_IDEFI
+                                riga("EFIID") = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(cx.DbMisBasePuro_get()).AskBaseCANId_Application_IDEFI
                                 riga("IsNumeric") = True
                                 riga("IsFloat") = valoreFloat
                                 riga("DataRecordCount") = 0
@@ -1912,8 +1912,8 @@ Public Class LogClass
         OneSingleRow = False
         SezioneLog = SezioneLog_in
         CondizionetriggerPerLoggare_memorizzata = False
-        triggerModeLogging = New CalculatedChannel(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).ECTCommObj, AppContext.AppContext.RemoteDeviceManager, ClientHelpers.ClientUtilityModule.DeviceKeyList)
-        triggerModeAlternativeInterval = New CalculatedChannel(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).ECTCommObj, AppContext.AppContext.RemoteDeviceManager, ClientHelpers.ClientUtilityModule.DeviceKeyList)
+        triggerModeLogging = New CalculatedChannel(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.RemoteDeviceManager, ClientHelpers.ClientUtilityModule.DeviceKeyList)
+        triggerModeAlternativeInterval = New CalculatedChannel(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.RemoteDeviceManager, ClientHelpers.ClientUtilityModule.DeviceKeyList)
     End Sub
     ''' <summary>
     ''' Disposes the session and clears the row buffers once; later calls do nothing.

@@ -367,9 +367,9 @@ Partial Public Class frmDeviceChannel
             If ControlCache.ContainsKey(RetryCount) Then
                 For Each itemCtrlw As CtrlWinClass In ControlCache.Item(RetryCount).Values
                     If itemCtrlw.CtrlAggiornabile Then
-                        If AppContext.AppContext.CommunicationDevices(0).ECTCommObj.DevIDVAR.ContainsKey(itemCtrlw.DbMisBasePuro_get()) Then
-                            MachineLine = AppContext.AppContext.CommunicationDevices(0).ECTCommObj.DevIDVAR(itemCtrlw.DbMisBasePuro_get()).LineString_Application
-                            MachineBitRate = AppContext.AppContext.CommunicationDevices(0).ECTCommObj.DevIDVAR(itemCtrlw.DbMisBasePuro_get()).BitRate_Application
+                        If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.ContainsKey(itemCtrlw.DbMisBasePuro_get()) Then
+                            MachineLine = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(itemCtrlw.DbMisBasePuro_get()).LineString_Application
+                            MachineBitRate = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(itemCtrlw.DbMisBasePuro_get()).BitRate_Application
                             Exit For
                         End If
                     End If
@@ -863,8 +863,8 @@ Partial Public Class frmDeviceChannel
             Dim BDeviceIsMain As Boolean = False
             myDeviceMAIN = ""
             Dim DeviceDS As Data.DataSet = CurrentDeviceDataSet()
-            TalvaLor.DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommunicationDevices(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, IsGridVisible, BDeviceIsMain, True, True, DeviceDS, CurrentDeviceIsEncrypted(), AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_CompleteFormFullPath_FromUnknown(FileNameApertoDallUltimoRibaltamento), myDeviceMAIN)
-            Dim btabespcf As Boolean = AppContext.AppContext.CommunicationDevices(0).ECTCommObj.DevIDVAR(myDeviceMAIN).ElfOriented
+            TalvaLor.DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, IsGridVisible, BDeviceIsMain, True, True, DeviceDS, CurrentDeviceIsEncrypted(), AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_CompleteFormFullPath_FromUnknown(FileNameApertoDallUltimoRibaltamento), myDeviceMAIN)
+            Dim btabespcf As Boolean = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(myDeviceMAIN).ElfOriented
             ' CurrentConfig.ElfOriented is set from the opened device here. The descriptor,
             ' calibration and channel refreshes and the reselect branches read it afterwards, so
             ' this method runs first in every refresh sequence.
@@ -1073,10 +1073,10 @@ Partial Public Class frmDeviceChannel
             Dim BDeviceIsMain As Boolean = False
             myDeviceMAIN = ""
             Dim DeviceDS As Data.DataSet = CurrentDeviceDataSet()
-            TalvaLor.DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommunicationDevices(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, IsGridVisible, BDeviceIsMain, True, True, DeviceDS, CurrentDeviceIsEncrypted(), AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_CompleteFormFullPath_FromUnknown(FileNameApertoDallUltimoRibaltamento), myDeviceMAIN)
+            TalvaLor.DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, IsGridVisible, BDeviceIsMain, True, True, DeviceDS, CurrentDeviceIsEncrypted(), AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_CompleteFormFullPath_FromUnknown(FileNameApertoDallUltimoRibaltamento), myDeviceMAIN)
 
 
-            Dim btabespcf As Boolean = AppContext.AppContext.CommunicationDevices(0).ECTCommObj.DevIDVAR(myDeviceMAIN).ElfOriented
+            Dim btabespcf As Boolean = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(myDeviceMAIN).ElfOriented
             CurrentConfig.ElfOriented = btabespcf
             If CurrentDeviceDataSet.Tables.Contains(CurrentConfig.TableName) Then
                 Dim currentDtb As Data.DataTable

@@ -20,7 +20,7 @@ Partial Public Class frmLog
                 ApplicationState.LogService.LogFormEnabled = Nothing
                 ApplicationState.LogService.LogFormEnabledExist = False
 
-                AppContext.AppContext.MainWindow.SBL_LogAutoIco.Visible = False
+                AppContext.AppContext.MainForm.SBL_LogAutoIco.Visible = False
 
             Case LogModeEnum.FIXEDAREA 'LOG_FIXEDAREAMODE
 
@@ -28,7 +28,7 @@ Partial Public Class frmLog
                 ApplicationState.LogService.BackGroundLogEnabled = Nothing
                 ApplicationState.LogService.BackGroundLogEnabledExist = False
 
-                AppContext.AppContext.MainWindow.SBL_LogFixedAreaAutoIco.Visible = False
+                AppContext.AppContext.MainForm.SBL_LogFixedAreaAutoIco.Visible = False
 
             Case LogModeEnum.MANUAL 'LOG_MANUALMODE
                 ApplicationState.LogService.FormGestioneLogFileManualeRec.Dispose()
@@ -37,8 +37,8 @@ Partial Public Class frmLog
 
                 ' The manual icon is both hidden and disabled, while the other modes only hide
                 ' theirs.
-                AppContext.AppContext.MainWindow.SBL_LogManRec.Visible = False
-                AppContext.AppContext.MainWindow.SBL_LogManRec.Enabled = False
+                AppContext.AppContext.MainForm.SBL_LogManRec.Visible = False
+                AppContext.AppContext.MainForm.SBL_LogManRec.Enabled = False
 
         End Select
 
@@ -270,7 +270,7 @@ Partial Public Class frmLog
         Me.ConditionResultTextBox.Text = ""
 
         'Calcolo formula
-        Me._currentLog.triggerModeLogging.SetFormula(AppContext.AppContext.CalculationContext, MelriZaCommonModule.IsGridVisible, ConditionTextBox.Text, True, AppContext.AppContext.AlterDevice)
+        Me._currentLog.triggerModeLogging.SetFormula(AppContext.AppContext.MainForm, MelriZaCommonModule.IsGridVisible, ConditionTextBox.Text, True, AppContext.AppContext.AlterDeviceMode)
 
 
     End Sub
@@ -300,7 +300,7 @@ Partial Public Class frmLog
         Me.ConditionResultTextBoxAlternativeInterval.Text = ""
 
         'Calcolo formula
-        Me._currentLog.triggerModeAlternativeInterval.SetFormula(AppContext.AppContext.CalculationContext, MelriZaCommonModule.IsGridVisible, Me.ConditionTextBoxAlternativeInterval.Text, True, AppContext.AppContext.AlterDevice)
+        Me._currentLog.triggerModeAlternativeInterval.SetFormula(AppContext.AppContext.MainForm, MelriZaCommonModule.IsGridVisible, Me.ConditionTextBoxAlternativeInterval.Text, True, AppContext.AppContext.AlterDeviceMode)
 
     End Sub
 

@@ -44,7 +44,7 @@ Public Class frmMDI
         MainWindowModule.SecondaryStatusStrip = MainStatusStrip
         ' Set in the constructor, so code running during Load can already reach this form through
         ' AppContext.
-        AppContext.AppContext.MdiForm = Me
+        AppContext.AppContext.MainForm = Me
     End Sub
 
     Private Sub frmMDI_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -160,8 +160,8 @@ Public Class frmMDI
 
             ' The designer creates the form and MainToolStrip disabled. They are enabled only
             ' here, after the workspace has been restored.
-            AppContext.AppContext.hk_MDIFrmDisplays.Enabled = True
-            AppContext.AppContext.hk_MDIFrmDisplays.MainToolStrip.Enabled = True
+            AppContext.AppContext.MainForm.Enabled = True
+            AppContext.AppContext.MainForm.MainToolStrip.Enabled = True
             AppContext.AppContext.FormFirstLoaded = True
 
         End If
@@ -581,7 +581,7 @@ Public Class frmMDI
         If MelriZaCommonModule.IsGridVisible Then
             If AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Then
                 AppContext.AppContext.AlarmManager.StopAlarmMode()
-                AppContext.AppContext.hk_MDIFrmDisplays.AlarmCommand.Image = My.Resources.blue_light
+                AppContext.AppContext.MainForm.AlarmCommand.Image = My.Resources.blue_light
             Else
                 Dim AlarmForm As New frmAlarm()
                 Dim Result As System.Windows.Forms.DialogResult = AlarmForm.ShowDialog()
@@ -591,7 +591,7 @@ Public Class frmMDI
                     ' request. If the start did not take, a message is shown and the icon stays
                     ' blue_light. Cancelling the dialog changes nothing.
                     If AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Then
-                        AppContext.AppContext.hk_MDIFrmDisplays.AlarmCommand.Image = My.Resources.blue_light_hi
+                        AppContext.AppContext.MainForm.AlarmCommand.Image = My.Resources.blue_light_hi
                     Else
                         MessageBoxHelper.ShowMessage(Me, AppContext.AppContext.AlarmMessage, AppContext.AppContext.AlarmTitle, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 600, New String() {})
                     End If

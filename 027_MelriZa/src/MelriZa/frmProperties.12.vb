@@ -77,7 +77,7 @@ Partial Public Class frmProperties
         ' Only when this device is not ElfOriented is the static table index appended. Str pads
         ' positive numbers with a leading space, which Trim removes, so index 12 gives " [12]" and
         ' the cell reads "FactoryName [12]".
-        If Global.AppContext.AppContext.CommunicationNets(0).ECTCommObj.DevIDVAR _
+        If Global.AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR _
         (FormController.ActiveControl.DbMisBasePuro).ElfOriented = False Then
             StringaCon_The_Static_Table_Number_Of_Variable = " [" & _
             Trim(Str(FormController.ActiveControl.VarAddressAndSize. _

@@ -38,7 +38,7 @@ Partial Public Class frmProperties
             If ctrlW.CtrlAggiornabile And ctrlW.Selected Then
                 Select Case ctrlW.tipo
                     Case 6
-                        If dispMan.FormStates(ctrlW.windowindex).setCurrentDtb(AppContext.AppContext.lang, AppContext.AppContext.DatabaseName, ctrlW.DbMisCompleto_get, AppContext.AppContext.DeviceCatalog) Then
+                        If dispMan.FormStates(ctrlW.windowindex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, ctrlW.DbMisCompleto_get, AppContext.AppContext.DeviceCatalog) Then
                             SuperDebugPrint(ctrlW.CorrectionTypeDaDDBReadOnly)
                             ' Per-control rebuild runs only when the database switch succeeded and
                             ' more than one control is selected.
@@ -51,7 +51,7 @@ Partial Public Class frmProperties
                         ' recalculated for a selected type 6 control.
                         KnobController.RecalculateKnobRange(CalibrationTools.GetActiveWindowIndex(), ctrlW)
                     Case 5
-                        If dispMan.FormStates(ctrlW.windowindex).setCurrentDtb(AppContext.AppContext.lang, AppContext.AppContext.DatabaseName, ctrlW.DbMisCompleto_get, AppContext.AppContext.DeviceCatalog) Then
+                        If dispMan.FormStates(ctrlW.windowindex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, ctrlW.DbMisCompleto_get, AppContext.AppContext.DeviceCatalog) Then
                             SuperDebugPrint(ctrlW.CorrectionTypeDaDDBReadOnly)
                             If dispMan.ItemControllers(CalibrationTools.GetActiveWindowIndex()).CountSelected() > 1 Then
                                 dispMan.ItemControllers(CalibrationTools.GetActiveWindowIndex()).AggCtrlPerCtrlSpez(True, ctrlW, -1, False, True, True)
@@ -81,7 +81,7 @@ Partial Public Class frmProperties
                         If dispMan.ItemControllers(ctrlW1.windowindex).CountSelected() = 1 Then
                             ' The flag is always read from the first device, whatever window the
                             ' control is on.
-                            If AppContext.AppContext.CTRLDevice(0).ECTCommObj.DevIDVAR(nomedevice).ElfOriented Then
+                            If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(nomedevice).ElfOriented Then
                                 Select Case ctrlW1.tipo
                                     Case 11, 13
                                         ' The source device name is taken from row 3 of the main
@@ -92,7 +92,7 @@ Partial Public Class frmProperties
                                         ' leaves the sizes as they were.
                                         Dim firstsize1 As Integer = ctrlW1.VarAddressAndSize.VarSource.VariableDesignedSize(dispMan.IsGridVisible)
                                         Dim firstsize2 As Integer = ctrlW1.VarAddressAndSize.VarSource.CustomSize(dispMan.IsGridVisible)
-                                        ctrlW1.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.AppContext.CTRLDevice(0).ECTCommObj, _
+                                        ctrlW1.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.AppContext.Devices(0).ECTCommObj, _
                                                                                         nomedevice, dispMan.IsGridVisible, SorgnDevice, 0)
                                         ctrlW1.VarAddressAndSize.VarSource.VariableDesignedSize(dispMan.IsGridVisible) = firstsize1
                                         ctrlW1.VarAddressAndSize.VarSource.CustomSize(dispMan.IsGridVisible) = firstsize2
@@ -107,7 +107,7 @@ Partial Public Class frmProperties
                                         Dim SorgnDevice As String = Me._mainGrid.Rows(3).Cells(Me.selcol).Value
                                         Dim firstsize1 As Integer = ctrlW1.VarAddressAndSize.VarSource.VariableDesignedSize(dispMan.IsGridVisible)
                                         Dim firstsize2 As Integer = ctrlW1.VarAddressAndSize.VarSource.CustomSize(dispMan.IsGridVisible)
-                                        ctrlW1.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.AppContext.CTRLDevice(0).ECTCommObj, _
+                                        ctrlW1.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.AppContext.Devices(0).ECTCommObj, _
                                                                                         nomedevice, dispMan.IsGridVisible, SorgnDevice, 0)
                                         ctrlW1.VarAddressAndSize.VarSource.VariableDesignedSize(dispMan.IsGridVisible) = firstsize1
                                         ctrlW1.VarAddressAndSize.VarSource.CustomSize(dispMan.IsGridVisible) = firstsize2

@@ -151,7 +151,7 @@ Partial Public Class frmProperties
                                                         ' On an ElfOriented device the row 3 text is a
                                                         ' channel name. Text starting with "*" or "0x" is
                                                         ' not taken as a name.
-                                                        If AppContext.AppContext.ListElaboratori(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
+                                                        If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
                                                             Dim labeltext As String
 
                                                             labeltext = _mainGrid.Rows(3).Cells(ValoreColonna).Value
@@ -231,9 +231,9 @@ Partial Public Class frmProperties
                                             ' The device XML is read into a temporary DataSet.
                                             ' Properties, file name and colours are refreshed only
                                             ' if the read succeeds.
-                                            If AppContext.AppContext.DeviceCatalog.MyReadXML_device_MACRO(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteInterface, AppContext.AppContext.AlterDeviceMode, copyclidatabaseasim, FormController.ActiveControl.DbMisCompleto_get(), False, 0, False, False, 0, 0, True, refreshDevice, False, False) Then
+                                            If AppContext.AppContext.DeviceCatalog.MyReadXML_device_MACRO(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, copyclidatabaseasim, FormController.ActiveControl.DbMisCompleto_get(), False, 0, False, False, 0, 0, True, refreshDevice, False, False) Then
 
-                                                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.ListElaboratori(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, False, True, True, copyclidatabaseasim, refreshDevice, FormController.ActiveControl.DbMisCompleto_get(), filemis)
+                                                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, False, True, True, copyclidatabaseasim, refreshDevice, FormController.ActiveControl.DbMisCompleto_get(), filemis)
 
                                                 FormController.ActiveControl.DbMisBasePuro_set(filemis)
 
@@ -327,7 +327,7 @@ Partial Public Class frmProperties
 
                                                         Dim nomeale As String
 
-                                                        If Not AppContext.AppContext.ListElaboratori(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
+                                                        If Not AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
                                                             ' This is the same "*N" form that is parsed above on
                                                             ' the next click. Str(12) gives " 12" with a leading
                                                             ' sign space, and Trim removes it, so the result is
@@ -339,7 +339,7 @@ Partial Public Class frmProperties
 
                                                         FormController.ActiveControl.CustomTitle = nomeale
 
-                                                        If AppContext.AppContext.ListElaboratori(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
+                                                        If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
                                                             ' On ElfOriented devices the selected Offset becomes
                                                             ' the custom size for the current IsGridVisible
                                                             ' state.
@@ -368,7 +368,7 @@ Partial Public Class frmProperties
 
                                                 Dim PostFixThing As String = ""
 
-                                                If Not AppContext.AppContext.ListElaboratori(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
+                                                If Not AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
                                                     ' Non-ElfOriented devices show the index after the
                                                     ' name, for example "NAME [12]". The Tag keeps only
                                                     ' the name, without the suffix.
@@ -518,7 +518,7 @@ Partial Public Class frmProperties
 
                                         ' The picker is shown only if the device XML loads into
                                         ' its DataSet.
-                                        If AppContext.AppContext.DeviceCatalog.MyReadXML_device_MACRO(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteInterface, AppContext.AppContext.AlterDeviceMode, AltrofrmDescriptorType.MyDb, FormController.ActiveControl.DbMisCompleto_get(), False, 0, False, False, 0, 0, True, False, False, False) Then
+                                        If AppContext.AppContext.DeviceCatalog.MyReadXML_device_MACRO(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, AltrofrmDescriptorType.MyDb, FormController.ActiveControl.DbMisCompleto_get(), False, 0, False, False, 0, 0, True, False, False, False) Then
 
                                             If AltrofrmDescriptorType.ShowDialog(Me) = DialogResult.OK Then
 

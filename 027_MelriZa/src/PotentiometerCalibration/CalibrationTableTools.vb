@@ -161,7 +161,7 @@ Module CalibrationTableTools
                     rawBytes(1) = pot.TabellaGetByte(bp1Offset + (index * bp1Bytes), tableBytes)
                     If bp1Bytes = 2 Then
                         rawBytes(2) = pot.TabellaGetByte(bp1Offset + (index * bp1Bytes) + 1, tableBytes)
-                        rawValue = BytesToLong(rawBytes, bp1Bytes, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(pot.DeviceName).LSBMSB)
+                        rawValue = BytesToLong(rawBytes, bp1Bytes, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(pot.DeviceName).LSBMSB)
                     Else
                         rawValue = rawBytes(1)
                     End If
@@ -197,7 +197,7 @@ Module CalibrationTableTools
                         rawBytes(1) = pot.TabellaGetByte(bp2Offset + (index * bp2Bytes), tableBytes)
                         If bp2Bytes = 2 Then
                             rawBytes(2) = pot.TabellaGetByte(bp2Offset + (index * bp2Bytes) + 1, tableBytes)
-                            rawValue = BytesToLong(rawBytes, bp2Bytes, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(pot.DeviceName).LSBMSB)
+                            rawValue = BytesToLong(rawBytes, bp2Bytes, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(pot.DeviceName).LSBMSB)
                         Else
                             rawValue = rawBytes(1)
                         End If
@@ -228,7 +228,7 @@ Module CalibrationTableTools
                 rawBytes(1) = pot.TabellaGetByte(pot.DataRow_OffsetByte, tableBytes)
                 If dataBytes = 2 Then
                     rawBytes(2) = pot.TabellaGetByte(pot.DataRow_OffsetByte + 1, tableBytes)
-                    rawValue = BytesToLong(rawBytes, dataBytes, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(pot.DeviceName).LSBMSB)
+                    rawValue = BytesToLong(rawBytes, dataBytes, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(pot.DeviceName).LSBMSB)
                 Else
                     rawValue = rawBytes(1)
                 End If
@@ -239,7 +239,7 @@ Module CalibrationTableTools
                     rawBytes(1) = pot.TabellaGetByte(pot.DataRow_OffsetByte + (index * bp1Bytes) + headerBytes, tableBytes)
                     If bp1Bytes = 2 Then
                         rawBytes(2) = pot.TabellaGetByte(pot.DataRow_OffsetByte + (index * bp1Bytes) + headerBytes + 1, tableBytes)
-                        rawValue = BytesToLong(rawBytes, bp1Bytes, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(pot.DeviceName).LSBMSB)
+                        rawValue = BytesToLong(rawBytes, bp1Bytes, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(pot.DeviceName).LSBMSB)
                     Else
                         rawValue = rawBytes(1)
                     End If
@@ -258,7 +258,7 @@ Module CalibrationTableTools
                         rawBytes(1) = pot.TabellaGetByte(pot.DataRow_OffsetByte + (index * bp2Bytes) + headerBytes, tableBytes)
                         If bp2Bytes = 2 Then
                             rawBytes(2) = pot.TabellaGetByte(pot.DataRow_OffsetByte + (index * bp2Bytes) + headerBytes + 1, tableBytes)
-                            rawValue = BytesToLong(rawBytes, bp2Bytes, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(pot.DeviceName).LSBMSB)
+                            rawValue = BytesToLong(rawBytes, bp2Bytes, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(pot.DeviceName).LSBMSB)
                         Else
                             rawValue = rawBytes(1)
                         End If
@@ -319,7 +319,7 @@ Module CalibrationTableTools
                 rawBytes(1) = pot.TabellaGetByte(byteOffset, tableBytes)
                 If dataBytes = 2 Then
                     rawBytes(2) = pot.TabellaGetByte(byteOffset + 1, tableBytes)
-                    rawValue = BytesToLong(rawBytes, dataBytes, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(pot.DeviceName).LSBMSB)
+                    rawValue = BytesToLong(rawBytes, dataBytes, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(pot.DeviceName).LSBMSB)
                 Else
                     rawValue = rawBytes(1)
                 End If
@@ -398,7 +398,7 @@ SkipAll:
     Public Function DownloadTableRange(ByVal startByte As Integer, ByVal endByte As Integer, ByRef control As TalvaLor.CtrlWinClass, ByRef pot As MelriZa.Controllo_tipo_potenziometro, ByRef buffer() As Byte) As Boolean
         DownloadTableRange = False
         If control.DbMisBasePuro_get() = "" Then Exit Function
-        If AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).StaticTableStartAddress.IsOK = False Then Exit Function
+        If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).StaticTableStartAddress.IsOK = False Then Exit Function
         DownloadTableRange = DownloadTableBytes(startByte, endByte, pot, buffer)
     End Function
     ''' <summary>
@@ -463,9 +463,9 @@ SkipAll:
         If MelriZaCommonModule.FormStates(windowIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, databaseName, AppContext.AppContext.DeviceCatalog) Then
 
             deviceFound = False
-            TalvaLor.DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, deviceFound, True, True, MelriZaCommonModule.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, databaseName, deviceName)
-            passwordContent = AppContext.AppContext.CommChannels(0).ECTCommObj.ContenutoCampoGetPassSt(MelriZaCommonModule.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
-            csiContent = AppContext.AppContext.CommChannels(0).ECTCommObj.ContenutoCampoCsiFromOpenedDatabase(MelriZaCommonModule.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
+            TalvaLor.DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, deviceFound, True, True, MelriZaCommonModule.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, databaseName, deviceName)
+            passwordContent = AppContext.AppContext.Devices(0).ECTCommObj.ContenutoCampoGetPassSt(MelriZaCommonModule.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
+            csiContent = AppContext.AppContext.Devices(0).ECTCommObj.ContenutoCampoCsiFromOpenedDatabase(MelriZaCommonModule.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
 
             memoryMapRows = MelriZaCommonModule.FormStates(windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("MemoryMap").[Select]("CalibrationType=" & Str(CByte(1)), "Counter ASC")
 
@@ -477,7 +477,7 @@ SkipAll:
             AppContext.AppContext.DeviceCatalog.RicavaInsiemi_download_upload_editable_exportable(memoryMapRows, 1, downloadRows, uploadRows, editableRows, exportableRows)
             ' The start of the first calibration-type-1 memory map row is the reference for
             ' turning the flag address into a table-relative word address.
-            ammStart = AppContext.AppContext.CommChannels(0).ECTCommObj.Get_XA_AMMStartAddress(MelriZaCommonModule.IsGridVisible, deviceName, memoryMapRows(0), "XA_AMMStartAddress")
+            ammStart = AppContext.AppContext.Devices(0).ECTCommObj.Get_XA_AMMStartAddress(MelriZaCommonModule.IsGridVisible, deviceName, memoryMapRows(0), "XA_AMMStartAddress")
 
             If ammStart.IsOK = False Then Exit Sub
 
@@ -491,12 +491,12 @@ SkipAll:
                 Exit Sub
             End If
 
-            tableStart = AppContext.AppContext.CommChannels(0).ECTCommObj.Get_XA_AMMStartAddress(MelriZaCommonModule.IsGridVisible, deviceName, editableRows(mapIndex - 1), "XA_AMMStartAddress")
+            tableStart = AppContext.AppContext.Devices(0).ECTCommObj.Get_XA_AMMStartAddress(MelriZaCommonModule.IsGridVisible, deviceName, editableRows(mapIndex - 1), "XA_AMMStartAddress")
 
             If tableStart.IsOK = False Then Exit Sub
 
-            If AppContext.AppContext.CommChannels(0).ECTCommObj.GetLunghezzaTabella(MelriZaCommonModule.IsGridVisible, editableRows(mapIndex - 1), deviceName, "XA_AMMStartAddress", "XA_AMMStopAddress", "XAV_SizeValue", tableLength) = False Then Exit Sub
-            pot.Parola_richiesta = AppContext.AppContext.CommChannels(0).ECTCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(editableRows(mapIndex - 1), deviceName, CalneZa.EvneZa.ContenutoCampoStpp(csiContent), passwordContent <> "", wordFlagAddress)
+            If AppContext.AppContext.Devices(0).ECTCommObj.GetLunghezzaTabella(MelriZaCommonModule.IsGridVisible, editableRows(mapIndex - 1), deviceName, "XA_AMMStartAddress", "XA_AMMStopAddress", "XAV_SizeValue", tableLength) = False Then Exit Sub
+            pot.Parola_richiesta = AppContext.AppContext.Devices(0).ECTCommObj.GetParolaFlagDaIndirizzoAssolutoInizioTab1(editableRows(mapIndex - 1), deviceName, CalneZa.EvneZa.ContenutoCampoStpp(csiContent), passwordContent <> "", wordFlagAddress)
             If pot.Parola_richiesta = True Then
                 If wordFlagAddress.IsOK = False Then
                     messageArgs = New String(-1) {}
@@ -526,10 +526,10 @@ SkipAll:
             If pot.Parola_richiesta = True Then
                 checkSkipped = False
                 passwordChanged = False
-                If AppContext.AppContext.GridFilterService.Check_Parola_Tabelle(CType(AppContext.AppContext.MainMenuForm, Form).Text, MelriZaCommonModule.IsGridVisible, AppContext.AppContext.CommChannels(0).ECTCommObj, deviceName, wordAddress.ReadOnlyAddressValue(), mapIndex, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName, False, checkSkipped, passwordChanged) = True Then
+                If AppContext.AppContext.GridFilterService.Check_Parola_Tabelle(CType(AppContext.AppContext.MainForm, Form).Text, MelriZaCommonModule.IsGridVisible, AppContext.AppContext.Devices(0).ECTCommObj, deviceName, wordAddress.ReadOnlyAddressValue(), mapIndex, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName, False, checkSkipped, passwordChanged) = True Then
                     passwordOk = True
 
-                    AppContext.AppContext.CommChannels(0).ECTCommObj.ApriMappa(deviceName, passwordContent, mapIndex, MelriZaCommonModule.IsGridVisible)
+                    AppContext.AppContext.Devices(0).ECTCommObj.ApriMappa(deviceName, passwordContent, mapIndex, MelriZaCommonModule.IsGridVisible)
                     ApplicationRuntime.PollingModule.CheckDescriptorCompatibility(windowIndex, deviceName, 1, mapIndex, wordAddress, control.StoreDescriptorName)
 
                     If passwordChanged = True Then
@@ -613,7 +613,7 @@ SkipAll:
                     If skipTableLoad = False Then
 
                         Dim staticTableStart As New CalneZa.AddressS
-                        staticTableStart = AppContext.AppContext.CommChannels(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(MelriZaCommonModule.IsGridVisible, control.DbMisBasePuro_get(), False, True)
+                        staticTableStart = AppContext.AppContext.Devices(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(MelriZaCommonModule.IsGridVisible, control.DbMisBasePuro_get(), False, True)
 
                         If staticTableStart.IsOK And App.KnobControl.KnobController.HasCalibrationPassword(control) Then
                             LoadCalibrationFromDatabase(control.windowindex, control.DbMisCompleto_get(), control, pot)
@@ -628,7 +628,7 @@ SkipAll:
 
                         ' ELF-oriented devices identify the variable by factory name, others by
                         ' static table index.
-                        If AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented Then
+                        If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented Then
                             variableKey = Trim(control.VarAddressAndSize.VarSource.FactoryName)
                         Else
                             variableKey = Trim(CStr(control.VarAddressAndSize.VarSource.StaticTableIndex))
@@ -826,8 +826,8 @@ SkipAll:
 
         If ComputeCorrectedValue(control, currentValue, currentRaw, newValue, newRaw) = True Then
 
-            If AppContext.AppContext.MainMenuForm.StoreCommandEnabled = True Then
-                AppContext.AppContext.MainMenuForm.StoreCommandEnabled = False
+            If AppContext.AppContext.MainForm.StoreCommandEnabled = True Then
+                AppContext.AppContext.MainForm.StoreCommandEnabled = False
             End If
 
             lastRow = pot.ultimaRigaModificata
@@ -995,10 +995,10 @@ SkipAll:
                 End If
 
                 oldRaw = pot.DataRow_Var_ScalingOrFormula.scaling.Ingtobin_X(oldValue, pot.NByteSingleValue, pot.DataRow_Signed, False)
-                SplitWordToBytes(oldRaw, CByte(pot.NByteSingleValue), oldBytes, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).LSBMSB, failed)
+                SplitWordToBytes(oldRaw, CByte(pot.NByteSingleValue), oldBytes, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).LSBMSB, failed)
 
                 newRaw = pot.DataRow_Var_ScalingOrFormula.scaling.Ingtobin_X(newValue, pot.NByteSingleValue, pot.DataRow_Signed, False)
-                SplitWordToBytes(newRaw, CByte(pot.NByteSingleValue), newBytes, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).LSBMSB, failed)
+                SplitWordToBytes(newRaw, CByte(pot.NByteSingleValue), newBytes, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).LSBMSB, failed)
 
                 If writeToDevice Then
                     ' Offset example: row 2, column 3, 8 BP1 points, 2-byte values and 24 axis
@@ -1026,10 +1026,10 @@ SkipAll:
                 End If
 
                 oldRaw = pot.DataRow_Var_ScalingOrFormula.scaling.Ingtobin_X(oldValue, pot.NByteSingleValue, pot.DataRow_Signed, False)
-                SplitWordToBytes(oldRaw, CByte(pot.NByteSingleValue), oldBytes, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).LSBMSB, failed)
+                SplitWordToBytes(oldRaw, CByte(pot.NByteSingleValue), oldBytes, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).LSBMSB, failed)
 
                 newRaw = pot.DataRow_Var_ScalingOrFormula.scaling.Ingtobin_X(newValue, pot.NByteSingleValue, pot.DataRow_Signed, False)
-                SplitWordToBytes(newRaw, CByte(pot.NByteSingleValue), newBytes, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).LSBMSB, failed)
+                SplitWordToBytes(newRaw, CByte(pot.NByteSingleValue), newBytes, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).LSBMSB, failed)
                 If writeToDevice Then
                     If WriteAndVerifyBytes(control.windowindex, pot, pot.DataRow_OffsetByte + (((row - 1) * pot.BreakPoint1_Count + (column - 1)) * pot.NByteSingleValue) + axesOffset, oldBytes, newBytes, modifiedBytes, pot.NByteSingleValue) = False Then
                         ShowCalibrationError(pot.DeviceName)
@@ -1046,10 +1046,10 @@ SkipAll:
             If row = 0 Or column = 0 Then Exit Sub
 
             oldRaw = pot.DataRow_Var_ScalingOrFormula.scaling.Ingtobin_X(oldValue, pot.NByteSingleValue, pot.DataRow_Signed, False)
-            SplitWordToBytes(oldRaw, CByte(pot.NByteSingleValue), oldBytes, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).LSBMSB, failed)
+            SplitWordToBytes(oldRaw, CByte(pot.NByteSingleValue), oldBytes, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).LSBMSB, failed)
 
             newRaw = pot.DataRow_Var_ScalingOrFormula.scaling.Ingtobin_X(newValue, pot.NByteSingleValue, pot.DataRow_Signed, False)
-            SplitWordToBytes(newRaw, CByte(pot.NByteSingleValue), newBytes, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).LSBMSB, failed)
+            SplitWordToBytes(newRaw, CByte(pot.NByteSingleValue), newBytes, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).LSBMSB, failed)
 
             If writeToDevice Then
                 If WriteAndVerifyBytes(control.windowindex, pot, pot.DataRow_OffsetByte + (((row - 1) * pot.BreakPoint1_Count + (column - 1)) * pot.NByteSingleValue) + axesOffset, oldBytes, newBytes, modifiedBytes, pot.NByteSingleValue) = False Then
@@ -1088,7 +1088,7 @@ SkipAll:
             modifiedBytes(firstIndex + byteIndex - 1).valueBefore = bytesBefore(byteIndex)
         Next
 
-        AppContext.AppContext.CommChannels(0).ECTCommObj.SCO_WriteCAN_ArrayBytes_Versioni(pot.DeviceName, address, bytesAfter, 1, byteCount)
+        AppContext.AppContext.Devices(0).ECTCommObj.SCO_WriteCAN_ArrayBytes_Versioni(pot.DeviceName, address, bytesAfter, 1, byteCount)
 
         ' The 10 ms pause comes before the first read-back, and the 500 ms verify window starts
         ' only after it.
@@ -1103,7 +1103,7 @@ SkipAll:
             readBytes = New Byte() {}
             ' The read counts only when exactly byteCount bytes come back. A short read counts as
             ' a mismatch. readBytes is 1-based.
-            If AppContext.AppContext.CommChannels(0).ECTCommObj.SCO_ReadCAN_versioni(MelriZaCommonModule.IsGridVisible, pot.DeviceName, address, byteCount, readBytes, readOk) = byteCount Then
+            If AppContext.AppContext.Devices(0).ECTCommObj.SCO_ReadCAN_versioni(MelriZaCommonModule.IsGridVisible, pot.DeviceName, address, byteCount, readBytes, readOk) = byteCount Then
                 Select Case byteCount
                     Case 1
                         If readBytes(1) <> bytesAfter(1) Then verified = False
@@ -1127,7 +1127,7 @@ SkipAll:
 
             If verified = True Then Exit Do
 
-            AppContext.AppContext.CommChannels(0).ECTCommObj.SCO_DisWren()
+            AppContext.AppContext.Devices(0).ECTCommObj.SCO_DisWren()
             Dim windowTitle As String
             windowTitle = App.DeviceStatus.CalibrationTools.GetWindowTitle(FormManagement.FormController.ActiveControl)
 
@@ -1136,7 +1136,7 @@ SkipAll:
             If ApplicationRuntime.PollingModule.OpenCalibrationMap(windowIndex, pot.DeviceName, 1, FormManagement.FormController.ActiveControl.StoreDescriptorName, 1, pot.ContenutoCampoPerAperturaMappa, pot.Parola_richiesta, pot.IndirizzoAssolutoWwTabSelezionata, windowTitle, False) = True Then
                 startTime = My.Computer.Clock.TickCount
             End If
-            AppContext.AppContext.CommChannels(0).ECTCommObj.SCO_EnWren()
+            AppContext.AppContext.Devices(0).ECTCommObj.SCO_EnWren()
         Loop While My.Computer.Clock.TickCount - startTime < 500
         Return verified
     End Function
@@ -1163,7 +1163,7 @@ SkipAll:
             Exit Sub
         End If
 
-        AppContext.AppContext.MainMenuForm.StoreCommandEnabled = False
+        AppContext.AppContext.MainForm.StoreCommandEnabled = False
         ' The previous polling state is saved so StoreDone can put it back instead of forcing
         ' polling on.
         pollingWasEnabled = AppContext.AppContext.PollingEnabled
@@ -1184,7 +1184,7 @@ SkipAll:
 
         ' Write-enable is turned on once around all cell writes and turned off after them.
         ' WriteAndVerifyBytes toggles it again only while retrying a failed verify.
-        AppContext.AppContext.CommChannels(0).ECTCommObj.SCO_EnWren()
+        AppContext.AppContext.Devices(0).ECTCommObj.SCO_EnWren()
 
         Dim windowIndex As Short
 
@@ -1206,7 +1206,7 @@ SkipAll:
             End If
         Next
 
-        AppContext.AppContext.CommChannels(0).ECTCommObj.SCO_DisWren()
+        AppContext.AppContext.Devices(0).ECTCommObj.SCO_DisWren()
 
         ' With RetryLimit 0 the knob refresh and the rescan are skipped, but the queued writes are
         ' still reported.
@@ -1237,7 +1237,7 @@ SkipAll:
 ' restored.
 StoreDone:
 
-        AppContext.AppContext.MainMenuForm.StoreCommandEnabled = True
+        AppContext.AppContext.MainForm.StoreCommandEnabled = True
         ApplicationRuntime.PollingModule.RefreshRequested = True
 
         AppContext.AppContext.PollingEnabled = pollingWasEnabled
@@ -1266,7 +1266,7 @@ StoreDone:
                         Dim rawBytes(2) As Byte
                         rawBytes(1) = tableBytes(.get_break_3d_byte_inizio(index))
                         rawBytes(2) = tableBytes(.get_break_3d_byte_inizio(index) + 1)
-                        rawValue = BytesToLong(rawBytes, .NByteSingleValue, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(pot.DeviceName).LSBMSB)
+                        rawValue = BytesToLong(rawBytes, .NByteSingleValue, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(pot.DeviceName).LSBMSB)
                     Else
                         rawValue = tableBytes(.get_break_3d_byte_inizio(index))
                     End If
@@ -1549,7 +1549,7 @@ SkipCorrection:
                 firstByte = 0
                 lastByte = 0
             Case Else
-                If AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(deviceName).LSBMSB = True Then
+                If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(deviceName).LSBMSB = True Then
                     firstByte = 0
                     lastByte = CShort(pot.NByteSingleValue - 1)
                     stepSize = 1
@@ -1586,7 +1586,7 @@ ReadFailed:
         Dim downloaded(byteCount - 1) As Byte
         ' The device call fills a 1-based buffer and returns 1 on success, hence downloaded(index
         ' + 1).
-        If AppContext.AppContext.CommChannels(0).ECTCommObj.SCO_Download_All_From_ECU_Memory_To_Base1_Buffer(True, pot.DeviceName, pot.iniziotabella + startByte, byteCount, downloaded) = 1 Then
+        If AppContext.AppContext.Devices(0).ECTCommObj.SCO_Download_All_From_ECU_Memory_To_Base1_Buffer(True, pot.DeviceName, pot.iniziotabella + startByte, byteCount, downloaded) = 1 Then
             For index = 0 To byteCount - 1
                 pot.TabellaLetByte(startByte + index, downloaded(index + 1), buffer)
             Next
@@ -1625,7 +1625,7 @@ DownloadDone:
 
         ' The Validated filter is used only for ELF-oriented devices whose CalibrationTypes table
         ' has that column. Other databases do not filter on it.
-        If AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented = True Then
+        If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented = True Then
             If formState.Dataset.Tables.Contains("CalibrationTypes") Then
                 If formState.Dataset.Tables("CalibrationTypes").Columns.Contains("Validated") Then
                     hasValidated = True
@@ -1658,7 +1658,7 @@ DownloadDone:
         End If
 
         rows = formState.Dataset.Tables("CalibrationCurves").[Select](filter)
-        CalneZa.CommonModuleAC.RiduciRigheInBaseACase2(rows, "Var_ReferenceChannel", referenceChannel, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
+        CalneZa.CommonModuleAC.RiduciRigheInBaseACase2(rows, "Var_ReferenceChannel", referenceChannel, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
 
         If rows.Length = 1 Then
             pot.condizioneReferenceChannel = 1
@@ -1674,13 +1674,13 @@ DownloadDone:
                     pot.SharedAxesBased = False
             End Select
 
-            LoadDataRowDefinition(formState.Dataset, pot, rows(0), AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
+            LoadDataRowDefinition(formState.Dataset, pot, rows(0), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
 
-            LoadBreakPoint1Definition(formState.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(formState.FullPathDatabaseName), pot, rows(0), AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
+            LoadBreakPoint1Definition(formState.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(formState.FullPathDatabaseName), pot, rows(0), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
 
-            LoadBreakPoint2Definition(formState.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(formState.FullPathDatabaseName), pot, rows(0), AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
+            LoadBreakPoint2Definition(formState.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(formState.FullPathDatabaseName), pot, rows(0), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
 
-            LoadBreakPoint3Definition(formState.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(formState.FullPathDatabaseName), pot, rows(0), AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
+            LoadBreakPoint3Definition(formState.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(formState.FullPathDatabaseName), pot, rows(0), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
 
             Return True
 
@@ -1697,7 +1697,7 @@ DownloadDone:
             End If
 
             rows = formState.Dataset.Tables("CalibrationMaps").[Select](filter)
-            CalneZa.CommonModuleAC.RiduciRigheInBaseACase2(rows, "Var_ReferenceChannel", referenceChannel, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
+            CalneZa.CommonModuleAC.RiduciRigheInBaseACase2(rows, "Var_ReferenceChannel", referenceChannel, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
 
             If rows.Length = 1 Then
                 pot.condizioneReferenceChannel = 1
@@ -1709,13 +1709,13 @@ DownloadDone:
                         pot.SharedAxesBased = False
                 End Select
 
-                LoadDataRowDefinition(formState.Dataset, pot, rows(0), AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
+                LoadDataRowDefinition(formState.Dataset, pot, rows(0), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
 
-                LoadBreakPoint1Definition(formState.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(formState.FullPathDatabaseName), pot, rows(0), AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
+                LoadBreakPoint1Definition(formState.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(formState.FullPathDatabaseName), pot, rows(0), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
 
-                LoadBreakPoint2Definition(formState.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(formState.FullPathDatabaseName), pot, rows(0), AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
+                LoadBreakPoint2Definition(formState.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(formState.FullPathDatabaseName), pot, rows(0), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
 
-                LoadBreakPoint3Definition(formState.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(formState.FullPathDatabaseName), pot, rows(0), AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
+                LoadBreakPoint3Definition(formState.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(formState.FullPathDatabaseName), pot, rows(0), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
 
                 Return True
 
@@ -1732,7 +1732,7 @@ DownloadDone:
                 End If
 
                 rows = formState.Dataset.Tables("CalibrationCuboids").[Select](filter)
-                CalneZa.CommonModuleAC.RiduciRigheInBaseACase2(rows, "Var_ReferenceChannel", referenceChannel, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
+                CalneZa.CommonModuleAC.RiduciRigheInBaseACase2(rows, "Var_ReferenceChannel", referenceChannel, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
 
                 ' Each cuboid row with the same labels is one BP3 plane. Its OffsetByte is that
                 ' plane's start, stored at 1-based plane indexes.
@@ -1741,13 +1741,13 @@ DownloadDone:
 
                     pot.SharedAxesBased = False
 
-                    LoadDataRowDefinition(formState.Dataset, pot, rows(0), AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
+                    LoadDataRowDefinition(formState.Dataset, pot, rows(0), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
 
-                    LoadBreakPoint1Definition(formState.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(formState.FullPathDatabaseName), pot, rows(0), AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
+                    LoadBreakPoint1Definition(formState.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(formState.FullPathDatabaseName), pot, rows(0), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
 
-                    LoadBreakPoint2Definition(formState.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(formState.FullPathDatabaseName), pot, rows(0), AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
+                    LoadBreakPoint2Definition(formState.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(formState.FullPathDatabaseName), pot, rows(0), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
 
-                    LoadBreakPoint3Definition(formState.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(formState.FullPathDatabaseName), pot, rows(0), AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
+                    LoadBreakPoint3Definition(formState.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(formState.FullPathDatabaseName), pot, rows(0), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
 
                     Dim cuboidRows() As System.Data.DataRow
                     cuboidRows =
@@ -2345,7 +2345,7 @@ DownloadDone:
 
         If MelriZaCommonModule.IsGridVisible Then
             readBytes = {}
-            If AppContext.AppContext.CommChannels(0).ECTCommObj.SCO_ReadCAN_versioni(MelriZaCommonModule.IsGridVisible, deviceName, address, 1, readBytes, readOk) = 1 Then
+            If AppContext.AppContext.Devices(0).ECTCommObj.SCO_ReadCAN_versioni(MelriZaCommonModule.IsGridVisible, deviceName, address, 1, readBytes, readOk) = 1 Then
                 value = readBytes(1)
                 Return True
             Else
@@ -2373,7 +2373,7 @@ DownloadDone:
 
     End Sub
     Public Function ConvertCustomValue(ByRef control As TalvaLor.CtrlWinClass, ByRef rawValue As UInt64, ByRef scaledValue As Double) As Double
-        Dim byteCount As Integer = AppContext.AppContext.CommChannels(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(control, AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
+        Dim byteCount As Integer = AppContext.AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(control, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(control.DbMisBasePuro_get).ElfOriented)
         Return control.CustomScaling.Bintoing_X(rawValue, byteCount, CalneZa.EvneZa.IsSigned(control.CustomConversionANDType))
     End Function
 
@@ -2745,8 +2745,8 @@ DownloadDone:
 
                 CalneZa.EvneZa.RicavaVariabiliFormule(deviceDataset, formulaVariables, Trim(control.StoreDescriptorName))
 
-                Dim limits As TalvaLor.ECTLimitsClass = New TalvaLor.ECTLimitsClass(AppContext.AppContext.CommChannels(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.GridFilterService, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName)
-                If limits.Leggi_valori_formula_on_line(CType(AppContext.AppContext.MainMenuForm, Form).Text, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), ownerForm, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, control.DbMisCompleto_get(), 1, formulaVariables) Then
+                Dim limits As TalvaLor.ECTLimitsClass = New TalvaLor.ECTLimitsClass(AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.GridFilterService, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName)
+                If limits.Leggi_valori_formula_on_line(CType(AppContext.AppContext.MainForm, Form).Text, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), ownerForm, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, control.DbMisCompleto_get(), 1, formulaVariables) Then
                     Dim minValue, maxValue As Double
 
                     If pot.DataRow_Var_ScalingOrFormula.FormulaID <> "" Then
@@ -2774,12 +2774,12 @@ DownloadDone:
 
         End If
         If pot.LimitBasedCalibrationScalings = True And pot.LimitsData = False Then
-            Dim limits As TalvaLor.ECTLimitsClass = New TalvaLor.ECTLimitsClass(AppContext.AppContext.CommChannels(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.GridFilterService, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName)
+            Dim limits As TalvaLor.ECTLimitsClass = New TalvaLor.ECTLimitsClass(AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.GridFilterService, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName)
 
             ' Indexes 0 to 30 allow LimitType up to 20, because ApplyLimitScaling also reads
             ' LimitType + 10.
             Dim limitValues(30) As Double
-            If limits.Leggi_limiti_on_line(CType(AppContext.AppContext.MainMenuForm, Form).Text, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), ownerForm, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, control.DbMisCompleto_get(), Trim(control.StoreDescriptorName), 1, limitValues) Then
+            If limits.Leggi_limiti_on_line(CType(AppContext.AppContext.MainForm, Form).Text, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), ownerForm, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, control.DbMisCompleto_get(), Trim(control.StoreDescriptorName), 1, limitValues) Then
 
                 If pot.DataRow_Var_ScalingOrFormula.LimitType > 0 Then
                     ' A failure stops the remaining scalings and leaves LimitsData False.

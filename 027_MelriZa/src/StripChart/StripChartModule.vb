@@ -997,7 +997,7 @@ Namespace StripChart
 
                 ' The always-true formula "1=1" replaces the always-false "1=2" armed in
                 ' InitializeLogging, and this is what fires the snapshot trigger.
-                _owner.Log.triggerModeLogging.SetFormula(AppContext.AppContext.e73rSdhZloG, MelriZaCommonModule.IsGridVisible, "1=1", True, AppContext.AppContext.oOurSFLjMId)
+                _owner.Log.triggerModeLogging.SetFormula(AppContext.AppContext.MainForm, MelriZaCommonModule.IsGridVisible, "1=1", True, AppContext.AppContext.AlterDeviceMode)
 
                 _lastSnapshotTick = System.Environment.TickCount
 
@@ -1028,7 +1028,7 @@ Namespace StripChart
                 ' Nothing is checked or added when the database file is missing.
                 If File.Exists(AppContext.AppContext.DeviceCatalog.CleanMultiDeviceSuffix(var_store)) Then
 
-                    If MelriZaCommonModule.FormStates(_windowIndex).setCurrentDtb(AppContext.AppContext.e73rSdhZloG, AppContext.AppContext.NoIrxUlxllk, var_store, AppContext.AppContext.DeviceCatalog) Then
+                    If MelriZaCommonModule.FormStates(_windowIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, var_store, AppContext.AppContext.DeviceCatalog) Then
 
                         Dim x As System.Data.DataTable
                         x = MelriZaCommonModule.FormStates(_windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels")
@@ -1048,7 +1048,7 @@ Namespace StripChart
 
                     If HasMin = False Or HasMax = False Then
 
-                        If MelriZaCommonModule.FormStates(_windowIndex).setCurrentDtb(AppContext.AppContext.e73rSdhZloG, AppContext.AppContext.NoIrxUlxllk, var_store, AppContext.AppContext.DeviceCatalog) Then
+                        If MelriZaCommonModule.FormStates(_windowIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, var_store, AppContext.AppContext.DeviceCatalog) Then
 
                             Dim x As System.Data.DataTable = MelriZaCommonModule.FormStates(_windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels")
 
@@ -1090,15 +1090,15 @@ Namespace StripChart
 
                     If System.IO.File.Exists(AppContext.AppContext.DeviceCatalog.CleanMultiDeviceSuffix(ctrlWin.DbMisCompleto_get())) Then
 
-                        If MelriZaCommonModule.FormStates(_windowIndex).setCurrentDtb(AppContext.AppContext.e73rSdhZloG, AppContext.AppContext.NoIrxUlxllk, ctrlWin.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
+                        If MelriZaCommonModule.FormStates(_windowIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, ctrlWin.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
 
                             Dim x As System.Data.DataTable = MelriZaCommonModule.FormStates(_windowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels")
 
-                            Dim Dv As DataView = MelriZaCommonModule.FormStates(_windowIndex).CurrentChannelBaseView(AppContext.AppContext.o0hrSL7E6iM(0).ECTCommObj.DevIDVAR(ctrlWin.DbMisBasePuro_get()).ElfOriented)
+                            Dim Dv As DataView = MelriZaCommonModule.FormStates(_windowIndex).CurrentChannelBaseView(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrlWin.DbMisBasePuro_get()).ElfOriented)
 
                             Dim foundRows As DataRowView()
 
-                            If AppContext.AppContext.o0hrSL7E6iM(0).ECTCommObj.DevIDVAR(ctrlWin.DbMisBasePuro_get()).ElfOriented = True Then
+                            If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrlWin.DbMisBasePuro_get()).ElfOriented = True Then
 
                                 Dim rowFilter As String
                                 ' Quotes are doubled because RowFilter is a DataColumn expression,
@@ -1135,7 +1135,7 @@ Namespace StripChart
 
                                 foundRows = Dv.FindRows(New [Object]() {ctrlWin.VarAddressAndSize.VarSource.FactoryName})
 
-                                RiduciRigheInBaseACase2(foundRows, "FactoryName", ctrlWin.VarAddressAndSize.VarSource.FactoryName, AppContext.AppContext.o0hrSL7E6iM(0).ECTCommObj.DevIDVAR(ctrlWin.DbMisBasePuro_get()).ElfOriented)
+                                RiduciRigheInBaseACase2(foundRows, "FactoryName", ctrlWin.VarAddressAndSize.VarSource.FactoryName, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrlWin.DbMisBasePuro_get()).ElfOriented)
                             Else
                                 Dim rowFilter As String
                                 rowFilter = "TabAdr=" & Str(ctrlWin.VarAddressAndSize.VarSource.StaticTableIndex)
@@ -1284,7 +1284,7 @@ Namespace StripChart
                             Case Else
                                 If showMessages = True Then
                                     Dim messageArgs As String() = {}
-                                    Dim ris As MsgBoxResult = DialogService.MessageBoxHelper.ds6rLSUjkf5(AppContext.AppContext.e73rSdhZloG, AppContext.AppContext.Eh2rxEFPYyi, AppContext.AppContext.SBFrxTS5Y8Q, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 58, messageArgs)
+                                    Dim ris As MsgBoxResult = DialogService.MessageBoxHelper.ds6rLSUjkf5(AppContext.AppContext.MainForm, AppContext.AppContext.Eh2rxEFPYyi, AppContext.AppContext.SBFrxTS5Y8Q, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 58, messageArgs)
                                 End If
 
                                 Return False
@@ -1301,7 +1301,7 @@ Namespace StripChart
                     If showMessages = True Then
 
                         Dim messageArgs As String() = {Str(CType(12, Byte))}
-                        Dim ris As MsgBoxResult = DialogService.MessageBoxHelper.ds6rLSUjkf5(AppContext.AppContext.e73rSdhZloG, AppContext.AppContext.Eh2rxEFPYyi, AppContext.AppContext.SBFrxTS5Y8Q, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 59, messageArgs)
+                        Dim ris As MsgBoxResult = DialogService.MessageBoxHelper.ds6rLSUjkf5(AppContext.AppContext.MainForm, AppContext.AppContext.Eh2rxEFPYyi, AppContext.AppContext.SBFrxTS5Y8Q, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 59, messageArgs)
 
                     End If
 
@@ -1503,7 +1503,7 @@ Namespace StripChart
 
                 ' The always-false formula "1=2" keeps the trigger idle until OnSnapshotClick
                 ' switches it to "1=1".
-                _owner.Log.triggerModeLogging.SetFormula(AppContext.AppContext.e73rSdhZloG, MelriZaCommonModule.IsGridVisible, "1=2", True, AppContext.AppContext.oOurSFLjMId)
+                _owner.Log.triggerModeLogging.SetFormula(AppContext.AppContext.MainForm, MelriZaCommonModule.IsGridVisible, "1=2", True, AppContext.AppContext.AlterDeviceMode)
 
                 _owner.Log.triggerModeLogging_sBefore = 32
 
@@ -1518,7 +1518,7 @@ Namespace StripChart
 
                 Dim idCanInFile As Boolean
 
-                settingValue = CLng(Val(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.NoIrxUlxllk, AppContext.AppContext.oOurSFLjMId, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "IDCanInFile", settingFlag)))
+                settingValue = CLng(Val(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "IDCanInFile", settingFlag)))
 
                 ' Any nonzero stored value turns the ID option on; an empty or non-numeric setting
                 ' reads as 0 through Val.
@@ -1531,7 +1531,7 @@ Namespace StripChart
                 Dim semicolonReplacement As String
 
                 settingFlag = False
-                semicolonReplacement = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.NoIrxUlxllk, AppContext.AppContext.oOurSFLjMId, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "semi-colon_replacement", settingFlag)
+                semicolonReplacement = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "semi-colon_replacement", settingFlag)
 
                 ' An empty replacement defaults to "_" and is saved, so later runs read it back.
                 If semicolonReplacement = "" Then
@@ -1539,14 +1539,14 @@ Namespace StripChart
                     semicolonReplacement = "_"
 
                     settingFlag = False
-                    AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.NoIrxUlxllk, AppContext.AppContext.oOurSFLjMId, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "semi-colon_replacement", semicolonReplacement, settingFlag, False)
+                    AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "semi-colon_replacement", semicolonReplacement, settingFlag, False)
 
                 End If
 
                 Dim deviceNameAsPrefix As Boolean
 
                 settingFlag = False
-                settingValue = CLng(Val(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.NoIrxUlxllk, AppContext.AppContext.oOurSFLjMId, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "DeviceNameAsPrefixToChannelName", settingFlag)))
+                settingValue = CLng(Val(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "DeviceNameAsPrefixToChannelName", settingFlag)))
 
                 ' Only a stored value of exactly 1 enables the device-name prefix, unlike
                 ' IDCanInFile, which takes any nonzero value.
@@ -1562,7 +1562,7 @@ Namespace StripChart
                 '-----------------------------------------
 
                 settingFlag = False
-                settingValue = CLng(Val(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.NoIrxUlxllk, AppContext.AppContext.oOurSFLjMId, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "ChannelName", settingFlag)))
+                settingValue = CLng(Val(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "ChannelName", settingFlag)))
 
                 Dim Usa_Channel_CustomTitle As Boolean
 
@@ -1578,7 +1578,7 @@ Namespace StripChart
                 '--------------------------------------------------------
 
                 settingFlag = False
-                settingValue = CLng(Val(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.NoIrxUlxllk, AppContext.AppContext.oOurSFLjMId, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "TimeFormat", settingFlag)))
+                settingValue = CLng(Val(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "TimeFormat", settingFlag)))
 
                 Dim LogTimeDataOraSecondi As Boolean
 
@@ -2043,7 +2043,7 @@ Namespace StripChart
                     ' and no legend update.
                     If ctrlWin.DbMisBasePuro_get() <> "" Then
 
-                        If ctrlWin.CanCommunicate(AppContext.AppContext.o0hrSL7E6iM(0)) Then
+                        If ctrlWin.CanCommunicate(AppContext.AppContext.Devices(0)) Then
 
                             Dim sampleValue As Double = ctrlWin.Dato_ING_Scaled
 

@@ -60,7 +60,7 @@ Partial Friend Class DisplayController
                     ' With an empty DbMisCompleto_get, tmpELFOriented stays False when the byte
                     ' count is computed.
                     If Trim(CtrlMsg.DbMisCompleto_get) <> "" Then
-                        tmpELFOriented = AppContext.AppContext.MainForms(0).ECTCommObj.DevIDVAR(CtrlMsg.DbMisBasePuro_get).ElfOriented
+                        tmpELFOriented = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CtrlMsg.DbMisBasePuro_get).ElfOriented
                     End If
 
                     '************************************** sezione valore letto da device tranne che per grafico **********************************************
@@ -68,7 +68,7 @@ Partial Friend Class DisplayController
 
                         Case TalvaLor.MiscEnum.TipoControllo.Potenziometro
 
-                            numbytefiltrato = AppContext.AppContext.MainForms(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(CtrlMsg, tmpELFOriented)
+                            numbytefiltrato = AppContext.AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(CtrlMsg, tmpELFOriented)
 
                             ' calcolo valore max variabile 
                             dblValoreConv = KnobController.PowerOf(256, CShort(numbytefiltrato)) - 1
@@ -90,7 +90,7 @@ Partial Friend Class DisplayController
                                                     If (CtrlMsgPot.tipo = TalvaLor.MiscEnum.TipoControllo.Potenziometro) Then
                                                         If (CtrlMsgPot.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue = CtrlMsg.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue) Then
                                                             ' VERIFICA SE POT HA FOCUS, se lo ha non togliele enable JOG
-                                                            If AppContext.AppContext.MainForms(0).ECTCommObj.DevIDVAR(CtrlMsgPot.DbMisBasePuro_get).AskBaseCANId_Application_IDEFI = AppContext.AppContext.MainForms(0).ECTCommObj.DevIDVAR(CtrlMsg.DbMisBasePuro_get).AskBaseCANId_Application_IDEFI Then
+                                                            If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CtrlMsgPot.DbMisBasePuro_get).AskBaseCANId_Application_IDEFI = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CtrlMsg.DbMisBasePuro_get).AskBaseCANId_Application_IDEFI Then
                                                                 If CtrlMsgPot.windowindex = CalibrationTools.ActiveWindowIndex And MelriZaCommonModule.FormStates(CInt(CtrlMsgPot.windowindex)).Oggetto_focusato = CtrlMsgPot.ID Then
                                                                     SpedisciPotAbilitato = False
                                                                     ForzaZeroAutoGenerato = 0
@@ -167,7 +167,7 @@ Partial Friend Class DisplayController
                     End Select
 
 
-                    If (CtrlMsg.CanCommunicate(AppContext.AppContext.MainForms(0)) And (CtrlMsg.Autorizzato = True)) Then
+                    If (CtrlMsg.CanCommunicate(AppContext.AppContext.Devices(0)) And (CtrlMsg.Autorizzato = True)) Then
                         '************************** SEZIONE LETTURA PACCHETTO  *************************
                         Pollingfalso = False
 
@@ -185,7 +185,7 @@ Partial Friend Class DisplayController
 
                             Case TalvaLor.MiscEnum.TipoControllo.Potenziometro
 
-                                numbytefiltrato = AppContext.AppContext.MainForms(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(CtrlMsg, tmpELFOriented)
+                                numbytefiltrato = AppContext.AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(CtrlMsg, tmpELFOriented)
 
                                 Dim PotLimMin As Double
                                 Dim PotLimMax As Double
@@ -326,7 +326,7 @@ Partial Friend Class DisplayController
 
                                     valore_pot = dblVAlore 'valore selezionato
 
-                                    numbytefiltrato = AppContext.AppContext.MainForms(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(CtrlMsg, tmpELFOriented)
+                                    numbytefiltrato = AppContext.AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(CtrlMsg, tmpELFOriented)
 
                                     If CtrlMsg.DtbELFVarType <> ELFVariableType.TypeFloat Then
                                         If IsSigned(CtrlMsg.CustomConversionANDType) Then
@@ -359,12 +359,12 @@ Partial Friend Class DisplayController
                                     ' outside the loop and is only set when sending is enabled, so
                                     ' in the forced-default case it may still hold an earlier
                                     ' control's value.
-                                    If (CtrlMsg.CanCommunicate(AppContext.AppContext.MainForms(0)) And LeggiPot Or CtrlMsg.CanCommunicate(AppContext.AppContext.MainForms(0)) And ForzaZeroAutoGenerato = 1) Then
+                                    If (CtrlMsg.CanCommunicate(AppContext.AppContext.Devices(0)) And LeggiPot Or CtrlMsg.CanCommunicate(AppContext.AppContext.Devices(0)) And ForzaZeroAutoGenerato = 1) Then
                                         ' A write is sent only when the device value differs from
                                         ' the computed raw value. Without this check every refresh
                                         ' would write and then block in the read-back loop below.
                                         If (CtrlMsg.Valore_ULONG_DaDevice <> pot_decimalvalue_raw) Then
-                                            AppContext.AppContext.MainForms(0).ECTCommObj.WriteCAN_numero_versioni(CtrlMsg.DbMisBasePuro_get, CtrlMsg.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue, pot_decimalvalue_raw, CtrlMsg.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.MainForms(0).ECTCommObj.DevIDVAR(CtrlMsg.DbMisBasePuro_get).LSBMSB)
+                                            AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(CtrlMsg.DbMisBasePuro_get, CtrlMsg.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue, pot_decimalvalue_raw, CtrlMsg.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CtrlMsg.DbMisBasePuro_get).LSBMSB)
 
                                             Dim byte_array(-1) As Byte
 
@@ -380,7 +380,7 @@ Partial Friend Class DisplayController
 
                                             Do
                                                 ' questo e' un tentativo forzato di leggere indipendentemente dal secondo che passa se i dati sono o meno arrivati.....
-                                                AppContext.AppContext.MainForms(0).ECTCommObj.SCO_ReadDataCAN(True, CtrlMsg.DbMisBasePuro_get, CtrlMsg.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue, CtrlMsg.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), OldCounter, dato_can, byte_array)
+                                                AppContext.AppContext.Devices(0).ECTCommObj.SCO_ReadDataCAN(True, CtrlMsg.DbMisBasePuro_get, CtrlMsg.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue, CtrlMsg.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), OldCounter, dato_can, byte_array)
 
                                                 If ((My.Computer.Clock.TickCount - count) > 500) Then Exit Do
                                             Loop Until dato_can = pot_decimalvalue_raw
@@ -411,7 +411,7 @@ Partial Friend Class DisplayController
                                     End If
                                 Else
                                     valore_pot = dblVAlore
-                                    numbytefiltrato = AppContext.AppContext.MainForms(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(CtrlMsg, tmpELFOriented)
+                                    numbytefiltrato = AppContext.AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(CtrlMsg, tmpELFOriented)
 
                                     If IsSigned(CtrlMsg.CustomConversionANDType) Then
                                         If valore_pot >= (2 ^ (8 * numbytefiltrato)) / 2 Then
@@ -456,7 +456,7 @@ Partial Friend Class DisplayController
                                 uiCtrlMsg = GetGaugeControl(CtrlMsg.MyKeyInCollection, PropScrit)
 
                                 ' Gestione visiva defaul attributo polling falso
-                                If (CtrlMsg.CanCommunicate(AppContext.AppContext.MainForms(0)) = False) Then
+                                If (CtrlMsg.CanCommunicate(AppContext.AppContext.Devices(0)) = False) Then
                                     SetGaugePointerValue(CtrlMsg, CtrlMsg.Custom_TEXTCONTROL_LimMinimum_ING_scaled)
                                     ' The text is assigned only when it changes, to avoid
                                     ' repainting on every refresh.
@@ -609,7 +609,7 @@ Partial Friend Class DisplayController
                             Case TalvaLor.MiscEnum.TipoControllo.CtrlTestoAggiornabileApparizioneDaDatoVar
                                 ' "#" is written into the data before the memory dump refreshes,
                                 ' so an unauthorized or silent control shows no stale data.
-                                If (CtrlMsg.Autorizzato = False) Or (CtrlMsg.CanCommunicate(AppContext.AppContext.MainForms(0)) = False) Then
+                                If (CtrlMsg.Autorizzato = False) Or (CtrlMsg.CanCommunicate(AppContext.AppContext.Devices(0)) = False) Then
                                     CtrlMsg.DatoHex_Interpretato = "#"
                                 End If
                                 RefreshMemoryDump(CtrlMsg, True)

@@ -87,7 +87,7 @@ Partial Friend Class DisplayController
 		End If
 		' Form state is updated before any lookup can fail, so a False result still leaves the new
 		' device name and loaded parameters behind.
-		MelriZaCommonModule.FormStates(CurrentFormIndex).Base.Devicename = AppContext.AppContext.Connections(0).ECTCommObj.DevIDVAR(deviceKey).GetDeviceKeyWithOrWithoutMultiDeviceId
+		MelriZaCommonModule.FormStates(CurrentFormIndex).Base.Devicename = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(deviceKey).GetDeviceKeyWithOrWithoutMultiDeviceId
 		windowTitle = App.DeviceStatus.CalibrationTools.GetWindowTitle(ctrl)
 		ApplicationRuntime.PollingModule.LoadDeviceParameters(CurrentFormIndex, windowTitle)
 		baseAddress = 0
@@ -123,7 +123,7 @@ Partial Friend Class DisplayController
 		If typeRows.Length = 0 Then
 			Return False
 		End If
-		If AppContext.AppContext.Connections(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get).ElfOriented Then
+		If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get).ElfOriented Then
 			' The type's Address is parsed only for ELF-oriented devices, where offsets are stored
 			' relative to it.
 			baseAddress = CLng(ValTollerante_EsaDecSeparatori(CStr(typeRows(0).Item("Address")), False))
@@ -138,7 +138,7 @@ Partial Friend Class DisplayController
 		valueRows = New DataRow() {}
 		' ELF-oriented devices match rows by FactoryName; other devices match by byte offset
 		' within the table.
-		If AppContext.AppContext.Connections(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get).ElfOriented Then
+		If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get).ElfOriented Then
 			factoryName = ctrl.VarAddressAndSize.VarSource.FactoryName
 			filter = "(FactoryName='" & factoryName & "')" & " AND (" & "CalibrationTypeID='" & MelriZaCommonModule.FormStates(CurrentFormIndex).Base.Descriptor & "'" & ")"
 			' Only validated rows are accepted when the table carries that column.
@@ -255,7 +255,7 @@ Partial Friend Class DisplayController
 					ctrl.DtbLimMaximum_ING_scaled = CDbl(.Item("Var_MaxEdit"))
 					ctrl.Custom_TEXTCONTROL_LimMaximum_ING_scaled = ctrl.DtbLimMaximum_ING_scaled
 					ctrl.DtbNByte = CInt(.Item("NByte"))
-					If AppContext.AppContext.Connections(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get).ElfOriented Then
+					If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get).ElfOriented Then
 						' Only ELF-oriented devices take their size from the row's NByte. Other
 						' devices keep the size they already had.
 						ctrl.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible) = ctrl.DtbNByte
@@ -480,7 +480,7 @@ Partial Friend Class DisplayController
 					MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementScaling2Object = New ScaleConverter(1, 0, 0, 1, 1, 0, 1, 0, 0, 0, 0)
 				End If
 		End Select
-		If AppContext.AppContext.Connections(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get).ElfOriented Then
+		If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get).ElfOriented Then
 			' CalibrationOffset is the parsed row Address minus the type's base Address; for
 			' example 8000 - 6000 gives an offset of 2000. The full address written below is the
 			' unreduced 8000. baseAddress is set only under the same ElfOriented test, so it is

@@ -222,9 +222,9 @@ Namespace VEAXKUri1SumupvQThgK
             '-----------------
 
             Dim myEvmeLor As DorroLio.EvmeLor = AppContext.AppContext.DeviceCatalog
-            Dim someForm As System.Windows.Forms.Form = AppContext.AppContext.Form
-            Dim IRDMIface As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface = AppContext.AppContext.RemoteDeviceManagementAccessUnit
-            Dim devicetype As DorroLio.EvmeLor.AlterDeviceEnum = AppContext.AppContext.CurrentDeviceType
+            Dim someForm As System.Windows.Forms.Form = AppContext.AppContext.MainForm
+            Dim IRDMIface As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface = AppContext.AppContext.RemoteDeviceManager
+            Dim devicetype As DorroLio.EvmeLor.AlterDeviceEnum = AppContext.AppContext.AlterDeviceMode
             Dim file_da_aprire As String = MelriZaCommonModule.FormStates(IdxWin).Base.DeviceCompleFileName_full
 
             Dim useInProjectSharedDbMirror As Integer = 0
@@ -250,8 +250,8 @@ Namespace VEAXKUri1SumupvQThgK
 
                     Dim file_da_leggere As String = MelriZaCommonModule.FormStates(IdxWin).Base.DeviceCompleFileName_full
 
-                    Dim myECTLimitClass As New TalvaLor.ECTLimitsClass(AppContext.AppContext.CollectionPNMC(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManagementAccessUnit, AppContext.AppContext.GridFilterService, AppContext.AppContext.RunningLocation, MelriZaCommonModule.OperatorName)
-                    If myECTLimitClass.Leggi_valori_formula_on_line(CType(AppContext.AppContext.FormParent, System.Windows.Forms.Form).Text, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), myform, AppContext.AppContext.RemoteDeviceManagementAccessUnit, AppContext.AppContext.CurrentDeviceType, file_da_leggere, 1, Dictionary_Variabili_da_Formula) = True Then
+                    Dim myECTLimitClass As New TalvaLor.ECTLimitsClass(AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.GridFilterService, AppContext.AppContext.RunningLocation, MelriZaCommonModule.OperatorName)
+                    If myECTLimitClass.Leggi_valori_formula_on_line(CType(AppContext.AppContext.MainForm, System.Windows.Forms.Form).Text, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), myform, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, file_da_leggere, 1, Dictionary_Variabili_da_Formula) = True Then
                         Error_on_formula = True
                     End If
 
@@ -356,9 +356,9 @@ Namespace VEAXKUri1SumupvQThgK
             MainWindow.MainWindowModule.IsUpdating = False
 
             Dim il_main_root_rstate As Boolean
-            il_main_root_rstate = AppContext.AppContext.FormParent.RootTabContainer().Enabled
+            il_main_root_rstate = AppContext.AppContext.MainForm.RootTabContainer().Enabled
 
-            AppContext.AppContext.FormParent.RootTabContainer().Enabled = False
+            AppContext.AppContext.MainForm.RootTabContainer().Enabled = False
 
             If ResolveKind() = App.DeviceStatus.CalibrationTools.LoadStatus.HorizontalView Then
                 ' la visualizzazione è in orizzontale in multifinestra
@@ -513,7 +513,7 @@ Namespace VEAXKUri1SumupvQThgK
 
             MainWindow.MainWindowModule.IsUpdating = avanzamento_bar
 
-            AppContext.AppContext.FormParent.RootTabContainer().Enabled = il_main_root_rstate
+            AppContext.AppContext.MainForm.RootTabContainer().Enabled = il_main_root_rstate
 
             found_bar = False
             For Each controlmyformd As System.Windows.Forms.Control In ContentPanel.Controls

@@ -389,8 +389,8 @@ Partial Friend Class DisplayController
         ribbonOldstateEnabled = MainWindowModule.IsUpdating
         MainWindowModule.IsUpdating = False
         ' Disable the theme during the save because it cause garbage in the caption of the windows frame
-        themeEnabledOldstate = AppContext.AppContext.MainHost.GetStyleManager().Enabled
-        AppContext.AppContext.MainHost.GetStyleManager().Enabled = False
+        themeEnabledOldstate = AppContext.AppContext.MainForm.GetStyleManager().Enabled
+        AppContext.AppContext.MainForm.GetStyleManager().Enabled = False
 
 
         msPause(10)
@@ -463,7 +463,7 @@ Partial Friend Class DisplayController
         End If
         ' Ripristina lo stato originale
         MainWindowModule.IsUpdating = ribbonOldstateEnabled
-        AppContext.AppContext.MainHost.GetStyleManager().Enabled = themeEnabledOldstate
+        AppContext.AppContext.MainForm.GetStyleManager().Enabled = themeEnabledOldstate
 
     End Sub
 

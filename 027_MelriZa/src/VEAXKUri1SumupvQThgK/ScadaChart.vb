@@ -122,8 +122,8 @@ Partial Friend Class DisplayController
         Dim DevProtocollo As String = ""
         Dim DevBitRate As Integer = 0
         If CtrlCursor.DbMisBasePuro_get() <> "" Then
-            DevProtocollo = AppContext.AppContext.RtuList(0).ECTCommObj.DevIDVAR(CtrlCursor.DbMisBasePuro_get()).LineString_Application
-            DevBitRate = AppContext.AppContext.RtuList(0).ECTCommObj.DevIDVAR(CtrlCursor.DbMisBasePuro_get()).BitRate_Application
+            DevProtocollo = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CtrlCursor.DbMisBasePuro_get()).LineString_Application
+            DevBitRate = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CtrlCursor.DbMisBasePuro_get()).BitRate_Application
         Else
             SuperDebugPrint("no db")
         End If
@@ -140,10 +140,10 @@ Partial Friend Class DisplayController
                             ' Existing controls are compared only when their own line string and
                             ' bit rate are set. An existing ETHERNET control is compared like any
                             ' other.
-                            If AppContext.AppContext.RtuList(0).ECTCommObj.DevIDVAR(CtrlCopiato.DbMisBasePuro_get()).LineString_Application <> "" And AppContext.AppContext.RtuList(0).ECTCommObj.DevIDVAR(CtrlCopiato.DbMisBasePuro_get()).BitRate_Application <> 0 Then
+                            If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CtrlCopiato.DbMisBasePuro_get()).LineString_Application <> "" And AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CtrlCopiato.DbMisBasePuro_get()).BitRate_Application <> 0 Then
                                 ' A difference in either line string or bit rate from any one
                                 ' updatable control on the page is enough to refuse.
-                                If DevProtocollo <> AppContext.AppContext.RtuList(0).ECTCommObj.DevIDVAR(CtrlCopiato.DbMisBasePuro_get()).LineString_Application Or Not (DevBitRate = AppContext.AppContext.RtuList(0).ECTCommObj.DevIDVAR(CtrlCopiato.DbMisBasePuro_get()).BitRate_Application) Then
+                                If DevProtocollo <> AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CtrlCopiato.DbMisBasePuro_get()).LineString_Application Or Not (DevBitRate = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CtrlCopiato.DbMisBasePuro_get()).BitRate_Application) Then
                                     AreLineSettingsCompatible = False
                                     Exit For
                                 End If

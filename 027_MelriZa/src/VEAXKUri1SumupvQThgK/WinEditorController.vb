@@ -29,9 +29,9 @@ Partial Friend Class DisplayController
                     ' is readable, regardless of priority.
                     If ctrl.DbMisBasePuro_get() <> "" Then
                         'Runtime Native
-                        If AppContext.AppContext.Devs(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).StaticTableStartAddress.IsOK() Then
+                        If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).StaticTableStartAddress.IsOK() Then
                             'If want or device criticity is not Residente and variable is elettable
-                            If (Not lowpriority And Not AppContext.AppContext.Devs(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented) Or (Not ctrl.VarAddressAndSize.AddressIsOk(MelriZaCommonModule.IsGridVisible) And Not ctrl.VarAddressAndSize.VarSource.Illeggibile()) Then
+                            If (Not lowpriority And Not AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented) Or (Not ctrl.VarAddressAndSize.AddressIsOk(MelriZaCommonModule.IsGridVisible) And Not ctrl.VarAddressAndSize.VarSource.Illeggibile()) Then
                                 ' Continuous reading is set, and the last result cleared, for
                                 ' every control passing the priority test. This happens even when
                                 ' the subset check below then skips it.
@@ -102,7 +102,7 @@ Partial Friend Class DisplayController
             Dim current As String = LineConfigs(j).label
             If current <> "" Then
                 If subset = "" Or current.ToUpper = subset.ToUpper Then
-                    If AppContext.AppContext.Devs(0).ECTCommObj.DevIDVAR(current).StaticTableStartAddress.IsOK Then
+                    If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(current).StaticTableStartAddress.IsOK Then
                         Dim opres As Integer = ReadControls(current, onlyE)
                         Select Case opres
                             Case 1, 2

@@ -269,7 +269,7 @@ Partial Friend Class DisplayController
                         If CurrPrgSDK.FormController.ActiveControl.tipo <> Ctrl_Type.DIMMI And CurrPrgSDK.FormController.ActiveControl.DbMisCompleto_get() <> "" Then
                             ' Only the first entry of CommDevices is consulted. DevIDVAR is
                             ' indexed by the active control's DbMisBasePuro_get value.
-                            If AppContext.AppContext.CommDevices(0).ECTCommObj.DevIDVAR(CurrPrgSDK.FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
+                            If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CurrPrgSDK.FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
                                 Dim CurrCtrlDbMisc As String = CurrPrgSDK.FormController.ActiveControl.DbMisCompleto_get.ToUpper
                                 Dim CurrCtrlFactoryName As String = ""
                                 ' Starts True and is cleared only by a mismatch. It stays True

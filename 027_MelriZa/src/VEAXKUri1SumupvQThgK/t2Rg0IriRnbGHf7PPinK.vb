@@ -18,7 +18,7 @@ Namespace VEAXKUri1SumupvQThgK
             Dim StatusLabel = DirectCast(sender, ToolStripStatusLabel)
             Dim DeviceId As String = StatusLabel.Tag
             ' Status labels whose device is not ElfOriented do nothing when clicked.
-            If AppContext.AppContext.ELENCO_DriverECT(0).ECTCommObj.DevIDVAR(DeviceId).ElfOriented = False Then Exit Sub
+            If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(DeviceId).ElfOriented = False Then Exit Sub
             ' Only a label with tooltip text starts the change; that text is passed to the
             ' confirmation message as its argument.
             If StatusLabel.ToolTipText <> "" Then
@@ -34,14 +34,14 @@ Namespace VEAXKUri1SumupvQThgK
                     Dim Riuscito = False
                     ' The scan runs only when the client lock returns 1; any other value shows
                     ' message 304 and nothing is scanned.
-                    If AppContext.AppContext.ELENCO_DriverECT(0).ECTCommObj.SCO_Client_LockForMe = 1 Then
+                    If AppContext.AppContext.Devices(0).ECTCommObj.SCO_Client_LockForMe = 1 Then
                         Dim Z1 As Boolean
                         ' X, Y and Z1 are outputs of the scan. X is shown in the reset question, Y
                         ' is the device passed to ResetMainDevice, and Z1 chooses between messages
                         ' 302 and 303.
-                        Riuscito = AppContext.AppContext.RemoteDevManagementClass_Back.ScanForDevices2(AppContext.AppContext.ELENCO_DriverECT(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, CalibrationNotifier.GetDisplayManagerWindowName(), AppContext.AppContext.DbSessionID, DeviceId, X, Y, Z1)
+                        Riuscito = AppContext.AppContext.RemoteDevManagementClass_Back.ScanForDevices2(AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, CalibrationNotifier.GetDisplayManagerWindowName(), AppContext.AppContext.DbSessionID, DeviceId, X, Y, Z1)
                         ' The lock is released right after the scan, whether it succeeded or not.
-                        AppContext.AppContext.ELENCO_DriverECT(0).ECTCommObj.SCO_Client_UnLockForMe()
+                        AppContext.AppContext.Devices(0).ECTCommObj.SCO_Client_UnLockForMe()
                         If Riuscito = False Then
                             MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.Language, AppContext.AppContext.MessageStyle, MelriZaCommonModule.OperatorName, MsgBoxStyle.Exclamation, 301, Nothing)
                         Else
@@ -53,7 +53,7 @@ Namespace VEAXKUri1SumupvQThgK
                                 Ris2 = MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.Language, AppContext.AppContext.MessageStyle, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, 303, New String() {X})
                             End If
                             If Ris2 = MsgBoxResult.Yes Then
-                                If AppContext.AppContext.DeviceCatalog.ResetMainDevice(AppContext.AppContext.NoEvent, Y) Then
+                                If AppContext.AppContext.DeviceCatalog.ResetMainDevice(AppContext.AppContext.RemoteDeviceManager, Y) Then
                                     ' The reset request is sent only when ResetMainDevice reports
                                     ' success.
                                     EvneZa.Reset_Main_Device_Request(3)
@@ -108,10 +108,10 @@ Namespace VEAXKUri1SumupvQThgK
             Dim Coord_Y = 0
             Dim maxLargh = 0
             ' If setCurrentDtb fails, no control is laid out and the result stays True.
-            If MelriZaCommonModule.FormStates(WindowIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.NoEvent, MelriZaCommonModule.FormStates(WindowIndex).Base.DeviceCompleFileName_full, AppContext.AppContext.DeviceCatalog) Then
+            If MelriZaCommonModule.FormStates(WindowIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, MelriZaCommonModule.FormStates(WindowIndex).Base.DeviceCompleFileName_full, AppContext.AppContext.DeviceCatalog) Then
                 Dim DeviceNameOUTPUT As String = ""
                 Dim NO_MACHING_ASSOCIATION_FOUND = False
-                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.ELENCO_DriverECT(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, NO_MACHING_ASSOCIATION_FOUND, True, True, MelriZaCommonModule.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, _
+                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, NO_MACHING_ASSOCIATION_FOUND, True, True, MelriZaCommonModule.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, _
                                                             MelriZaCommonModule.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, _
                                                             MelriZaCommonModule.FormStates(WindowIndex).Base.DeviceCompleFileName_full, DeviceNameOUTPUT)
 

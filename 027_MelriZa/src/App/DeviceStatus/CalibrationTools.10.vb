@@ -88,35 +88,35 @@ Namespace App.DeviceStatus
         End Sub
 
         Public Sub UpdateCommandVisibility()
-            AppContext.AppContext.MainWindow.CommunicationLineVisible = True
+            AppContext.AppContext.MainForm.CommunicationLineVisible = True
 
             ' With the grid hidden, all alarm and log commands are hidden whatever the log setup.
             If Not IsGridVisible Then
 
-                AppContext.AppContext.MainWindow.AlarmCommand.Visible = False
-                AppContext.AppContext.MainWindow.AlarmSeparator.Visible = False
-                AppContext.AppContext.MainWindow.LogF3CommandVisible = False
-                AppContext.AppContext.MainWindow.LogManMainCommandVisible = False
-                AppContext.AppContext.MainWindow.WriteReadablePageCommandVisible = False
-                AppContext.AppContext.MainWindow.WriteReadableXLSPageCommandVisible = False
-                AppContext.AppContext.MainWindow.PotCommandVisible = False
-                AppContext.AppContext.MainWindow.PotSeparator.Visible = False
-                AppContext.AppContext.MainWindow.LogFixedAreaCommand.Visible = False
+                AppContext.AppContext.MainForm.AlarmCommand.Visible = False
+                AppContext.AppContext.MainForm.AlarmSeparator.Visible = False
+                AppContext.AppContext.MainForm.LogF3CommandVisible = False
+                AppContext.AppContext.MainForm.LogManMainCommandVisible = False
+                AppContext.AppContext.MainForm.WriteReadablePageCommandVisible = False
+                AppContext.AppContext.MainForm.WriteReadableXLSPageCommandVisible = False
+                AppContext.AppContext.MainForm.PotCommandVisible = False
+                AppContext.AppContext.MainForm.PotSeparator.Visible = False
+                AppContext.AppContext.MainForm.LogFixedAreaCommand.Visible = False
 
             Else
 
-                AppContext.AppContext.MainWindow.AlarmCommand.Visible = True
-                AppContext.AppContext.MainWindow.AlarmSeparator.Visible = True
-                AppContext.AppContext.MainWindow.PotCommandVisible = True
-                AppContext.AppContext.MainWindow.PotSeparator.Visible = True
-                AppContext.AppContext.MainWindow.LogF3CommandVisible = ApplicationState.LogService.GetGlobalLogCount(0) > 0 Or ApplicationState.LogService.UseFormatLogFN
-                AppContext.AppContext.MainWindow.LogManMainCommandVisible = ApplicationState.LogService.EnableLogManMain And
+                AppContext.AppContext.MainForm.AlarmCommand.Visible = True
+                AppContext.AppContext.MainForm.AlarmSeparator.Visible = True
+                AppContext.AppContext.MainForm.PotCommandVisible = True
+                AppContext.AppContext.MainForm.PotSeparator.Visible = True
+                AppContext.AppContext.MainForm.LogF3CommandVisible = ApplicationState.LogService.GetGlobalLogCount(0) > 0 Or ApplicationState.LogService.UseFormatLogFN
+                AppContext.AppContext.MainForm.LogManMainCommandVisible = ApplicationState.LogService.EnableLogManMain And
                     (ApplicationState.LogService.GetGlobalLogCount(4) > 0 Or ApplicationState.LogService.EnableCustomLogMan)
-                AppContext.AppContext.MainWindow.WriteReadablePageCommandVisible = ApplicationState.LogService.GetGlobalLogPageCount() > 0
+                AppContext.AppContext.MainForm.WriteReadablePageCommandVisible = ApplicationState.LogService.GetGlobalLogPageCount() > 0
                 ' The spreadsheet export additionally needs an installed Excel of major version 12
                 ' or later.
-                AppContext.AppContext.MainWindow.WriteReadableXLSPageCommandVisible = ApplicationState.LogService.GetGlobalLogPageCount() > 0 And IsExcelVersionSupported()
-                AppContext.AppContext.MainWindow.LogFixedAreaCommand.Visible = ApplicationState.LogService.GetGlobalLogCount(1) > 0 Or ApplicationState.LogService.HistoryWindowEnabled
+                AppContext.AppContext.MainForm.WriteReadableXLSPageCommandVisible = ApplicationState.LogService.GetGlobalLogPageCount() > 0 And IsExcelVersionSupported()
+                AppContext.AppContext.MainForm.LogFixedAreaCommand.Visible = ApplicationState.LogService.GetGlobalLogCount(1) > 0 Or ApplicationState.LogService.HistoryWindowEnabled
 
             End If
 
@@ -128,8 +128,8 @@ Namespace App.DeviceStatus
             ' The search controls are shown only while at least one database is loaded.
             Dim i = CountLoadedDatabases()
 
-            AppContext.AppContext.MainWindow.Immaginericerca2.Visible = i > 0
-            AppContext.AppContext.MainWindow.Testoricerca.Visible = i > 0
+            AppContext.AppContext.MainForm.Immaginericerca2.Visible = i > 0
+            AppContext.AppContext.MainForm.Testoricerca.Visible = i > 0
 
         End Sub
 
@@ -272,7 +272,7 @@ Namespace App.DeviceStatus
             ' never shows it again. Callers such as GetActiveWindowIndex and
             ' UpdateCommandVisibility trigger this.
             If CountLoadedDatabases = 0 Then
-                AppContext.AppContext.MainWindow.SBL_SAMPLINGRATE.Visible = False
+                AppContext.AppContext.MainForm.SBL_SAMPLINGRATE.Visible = False
             End If
 
         End Function
@@ -314,7 +314,7 @@ Namespace App.DeviceStatus
                                         ' The tab is switched only when the page has a name and it
                                         ' differs from the current page.
                                         If CalibrationData.ActiveWindowProvider.GetCurrentPageName() <> ItemControllers(currentActivePageNO).PageName And ItemControllers(currentActivePageNO).PageName <> "" Then
-                                            AppContext.AppContext.MainWindow.PagesTabStrip.SelectedTab = AppContext.AppContext.MainWindow.PagesTabStrip.GetItem(ItemControllers(currentActivePageNO).PageName)
+                                            AppContext.AppContext.MainForm.PagesTabStrip.SelectedTab = AppContext.AppContext.MainForm.PagesTabStrip.GetItem(ItemControllers(currentActivePageNO).PageName)
                                         End If
 
                                         ActivateWindowByIndex = True
@@ -421,7 +421,7 @@ Namespace App.DeviceStatus
 
                                 ' The splitter is expanded so the activated fixed screen is
                                 ' visible.
-                                If Not AppContext.AppContext.MainWindow.FixedScreensExpandableSplitter.Expanded Then AppContext.AppContext.MainWindow.FixedScreensExpandableSplitter.Expanded = True
+                                If Not AppContext.AppContext.MainForm.FixedScreensExpandableSplitter.Expanded Then AppContext.AppContext.MainForm.FixedScreensExpandableSplitter.Expanded = True
 
                                 ActivateWindowByIndex = True
                             Else

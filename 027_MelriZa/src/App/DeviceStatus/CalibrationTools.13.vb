@@ -145,7 +145,7 @@ Partial Friend Module CalibrationTools
         varlinkagloable = 0
         ' The address is computed from sQTABADR before the "*" is stripped, so the marker reaches
         ' CalcolaIndirizzoASize. The row lookups below use the stripped name.
-        CtrlWinTmp.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.AppContext.SeleDevDictionary(0).ECTCommObj, sQDbPure, MainImageDict.IsGridVisible, sQTABADR, 0)
+        CtrlWinTmp.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.AppContext.Devices(0).ECTCommObj, sQDbPure, MainImageDict.IsGridVisible, sQTABADR, 0)
         Dim Varok As Boolean
         Varok = False
         Dim isarray As Boolean = False
@@ -172,7 +172,7 @@ Partial Friend Module CalibrationTools
         ReDim tmparray(-1)
         ' A negative return counts as a failed read. tmparray starts empty and is filled by this
         ' call.
-        If (AppContext.AppContext.SeleDevDictionary(0).ECTCommObj.SCO_ReadCAN_versioni(MainImageDict.IsGridVisible, sQDbPure,
+        If (AppContext.AppContext.Devices(0).ECTCommObj.SCO_ReadCAN_versioni(MainImageDict.IsGridVisible, sQDbPure,
                                                                CtrlWinTmp.VarAddressAndSize.VarSource.FullAddressProperty(MainImageDict.IsGridVisible).ReadOnlyAddressValue(), CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), tmparray, tmpBuffer) < 0) Then
 
             sQaddress = "#"
@@ -189,7 +189,7 @@ Partial Friend Module CalibrationTools
         Dim adow As Byte = 0
         Dim q_selected_rows_brdcom() As DataRow = Nothing
 
-        If AppContext.AppContext.SeleDevDictionary(0).ECTCommObj.DevIDVAR(sQDbPure).ElfOriented = True Then
+        If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(sQDbPure).ElfOriented = True Then
             If isarray = False Then
 
                 Dim select_qstr As String
@@ -206,7 +206,7 @@ Partial Friend Module CalibrationTools
                     End If
                 End If
                 q_selected_rows_brdcom = sQrowDR.Select(select_qstr)
-                CalneZa.CommonModuleAC.RiduciRigheInBaseACase2(q_selected_rows_brdcom, "FactoryName", sQTABADR, AppContext.AppContext.SeleDevDictionary(0).ECTCommObj.DevIDVAR(sQDbPure).ElfOriented)
+                CalneZa.CommonModuleAC.RiduciRigheInBaseACase2(q_selected_rows_brdcom, "FactoryName", sQTABADR, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(sQDbPure).ElfOriented)
             Else
                 'pusho letteralmente la tabella in caso di array
                 is_the_original_string_switching_to_float = True
@@ -259,7 +259,7 @@ Partial Friend Module CalibrationTools
             ' LSBMSB order. Cases 2, 3 and 4 keep the buffer order.
             Select Case scaledtype * 256
                 Case 1280
-                    sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), AppContext.AppContext.SeleDevDictionary(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, tmparray)
+                    sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, tmparray)
                     sQaddress = "0x" & sQaddress
                     brettificato = sQaddress
                 Case 512
@@ -279,15 +279,15 @@ Partial Friend Module CalibrationTools
                     ' ELFVarType 3 reads the buffer as a floating value and scales it with
                     ' ScaleConv. Every other ELFVarType goes through the integer path below.
                     If adow = 3 Then
-                        sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), AppContext.AppContext.SeleDevDictionary(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, tmparray)
+                        sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, tmparray)
                         Dim vtemp As Double
                         Dim RealZ As Boolean
-                        vtemp = CalneZa.MathModule.GeneralReadFloatDataFromBuffer(tmparray, CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), AppContext.AppContext.SeleDevDictionary(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, RealZ)
+                        vtemp = CalneZa.MathModule.GeneralReadFloatDataFromBuffer(tmparray, CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, RealZ)
                         vtemp = ScaleConv.IngOrigToScaledIng_X_Double(vtemp)
                         brettificato = CalneZa.StringModule.NUM_to_STRINGA_formato(vtemp, output_format)
                         sQaddress = "0x" & sQaddress
                     Else
-                        sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), AppContext.AppContext.SeleDevDictionary(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, tmparray)
+                        sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, tmparray)
                         Dim vtemp2 As Double
                         Dim varulongdown As ULong
                         Try

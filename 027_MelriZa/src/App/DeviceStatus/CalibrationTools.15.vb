@@ -83,8 +83,8 @@ Partial Module CalibrationTools
         If (AppContext.AppContext.LJurShG1IXs) Then
 
             Dim sharedData As EvmeLor = AppContext.AppContext.DeviceCatalog
-            Dim remoteInterface As IRemoteDeviceManagementInterface = AppContext.AppContext.NoIrxUlxllk
-            Dim alterDevice As DorroLio.EvmeLor.AlterDeviceEnum = AppContext.AppContext.oOurSFLjMId
+            Dim remoteInterface As IRemoteDeviceManagementInterface = AppContext.AppContext.RemoteDeviceManager
+            Dim alterDevice As DorroLio.EvmeLor.AlterDeviceEnum = AppContext.AppContext.AlterDeviceMode
             Dim deviceName As String = ClientHelpers.ClientUtilityModule.LastDeviceName
 
             ' The state is saved as the text "1" or "0".

@@ -559,7 +559,7 @@ Partial Module CalibrationTools
             Dim unsupportedArgs() As String
             unsupportedArgs = unsupportedDevices.ToArray
 
-            MessageBoxHelper.ShowMessage(AppContext.AppContext.Session, AppContext.AppContext.MessageCaption, AppContext.AppContext.MessageTable, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 147, unsupportedArgs)
+            MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageCaption, AppContext.AppContext.MessageTable, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 147, unsupportedArgs)
 
             MelriZaCommonModule.FormStates(winIndex).StatoDatiModificati = False
             MelriZaCommonModule.FormStates(winIndex).Loaded = False
@@ -736,7 +736,7 @@ Partial Module CalibrationTools
                                             Dim messageArgs() As String
 
                                             messageArgs = {"[" & ctrl.DbMisCompleto_get() & " - EDI ID =" & Trim(CStr(canAddress)) & "]"}
-                                            answer = MessageBoxHelper.ShowMessage(AppContext.AppContext.Session, AppContext.AppContext.MessageCaption, AppContext.AppContext.MessageTable, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo, 18, messageArgs)
+                                            answer = MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageCaption, AppContext.AppContext.MessageTable, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo, 18, messageArgs)
 
                                             If answer = MsgBoxResult.Yes Then
                                                 ' CurrentConfig is the shared input of
@@ -792,10 +792,10 @@ Partial Module CalibrationTools
                                                     newResolved.Description = missingDeviceBase
                                                     resolvedAliases.Add(newResolved)
 
-                                                    If MelriZaCommonModule.FormStates(winIndex).setCurrentDtb(AppContext.AppContext.Session, AppContext.AppContext.ReadOnlyMode, selectedDevicePath, AppContext.AppContext.DeviceCatalog) Then
+                                                    If MelriZaCommonModule.FormStates(winIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, selectedDevicePath, AppContext.AppContext.DeviceCatalog) Then
                                                         Dim selectedLocked As Boolean
                                                         selectedLocked = False
-                                                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, selectedLocked, True, True, MelriZaCommonModule.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, selectedDevicePath, deviceBaseName)
+                                                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, selectedLocked, True, True, MelriZaCommonModule.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, selectedDevicePath, deviceBaseName)
                                                     End If
 
                                                 Else
@@ -830,10 +830,10 @@ Partial Module CalibrationTools
                                         ' replacement's complete path and description.
                                         ctrl.DbMis_set(dbBase, newComplete, newDescription)
 
-                                        If MelriZaCommonModule.FormStates(winIndex).setCurrentDtb(AppContext.AppContext.Session, AppContext.AppContext.ReadOnlyMode, ctrl.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
+                                        If MelriZaCommonModule.FormStates(winIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, ctrl.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
                                             Dim newLocked As Boolean
                                             newLocked = False
-                                            DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, newLocked, True, True, MelriZaCommonModule.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, ctrl.DbMisCompleto_get(), deviceBaseName)
+                                            DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, newLocked, True, True, MelriZaCommonModule.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, ctrl.DbMisCompleto_get(), deviceBaseName)
                                             firstDeviceBase = deviceBaseName
 
                                         End If
@@ -844,14 +844,14 @@ Partial Module CalibrationTools
                                         ' controls on one device share one load, while alternating
                                         ' devices reload each time.
                                         If UCase(ctrl.DbMisCompleto_get()) <> lastDevicePath Then
-                                            If MelriZaCommonModule.FormStates(winIndex).setCurrentDtb(AppContext.AppContext.Session, AppContext.AppContext.ReadOnlyMode, ctrl.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
+                                            If MelriZaCommonModule.FormStates(winIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, ctrl.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
                                                 Dim currentLocked As Boolean
 
                                                 currentLocked = False
 
                                                 deviceBaseName = ctrl.DbMisBasePuro_get()
 
-                                                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, currentLocked, True, True, MelriZaCommonModule.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, ctrl.DbMisCompleto_get(), deviceBaseName)
+                                                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, currentLocked, True, True, MelriZaCommonModule.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, ctrl.DbMisCompleto_get(), deviceBaseName)
                                                 firstDeviceBase = deviceBaseName
                                             End If
                                             lastDevicePath = UCase(ctrl.DbMisCompleto_get())
@@ -1434,7 +1434,7 @@ Partial Module CalibrationTools
 
                                 Dim addressText As String
                                 addressText = ExtractParenthesizedText(ctrl.CustomTitle).Trim
-                                If AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
+                                If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
                                     If ctrl.CustomTitle.ToUpper.StartsWith("0X") And (ctrl.tipo = 11 Or ctrl.tipo = 13) Then
                                         If addressText = "" Then
                                             ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.AbsoluteFromELF
@@ -1777,7 +1777,7 @@ Partial Module CalibrationTools
                         ' knob is then bound to its channel.
                         potControl = MelriZaCommonModule.ItemControllers(cachedCtrl.windowindex).GetPotentiometerControl(cachedCtrl.MyKeyInCollection, isLocked)
 
-                        If MelriZaCommonModule.FormStates(winIndex).setCurrentDtb(AppContext.AppContext.Session, AppContext.AppContext.ReadOnlyMode, cachedCtrl.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
+                        If MelriZaCommonModule.FormStates(winIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, cachedCtrl.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
                             CalibrationTableTools.ResolveStoreDescriptor(winIndex, MelriZaCommonModule.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cachedCtrl)
                             If KnobController.HasCalibrationPassword(cachedCtrl) And CalibrationTableTools.HasValidCalibrationType(MelriZaCommonModule.FormStates(cachedCtrl.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cachedCtrl) Then
                                 CalibrationTableTools.LoadCalibrationFromDatabase(cachedCtrl.windowindex, cachedCtrl.DbMisCompleto_get(), cachedCtrl, potControl)
@@ -1786,7 +1786,7 @@ Partial Module CalibrationTools
                                 ' ELF-oriented devices, and by the static table index as text
                                 ' otherwise.
                                 Dim variableName As String = ""
-                                If AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(cachedCtrl.DbMisBasePuro_get()).ElfOriented Then
+                                If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(cachedCtrl.DbMisBasePuro_get()).ElfOriented Then
                                     variableName = cachedCtrl.VarAddressAndSize.VarSource.FactoryName
                                 Else
                                     variableName = Trim(CStr(cachedCtrl.VarAddressAndSize.VarSource.StaticTableIndex))

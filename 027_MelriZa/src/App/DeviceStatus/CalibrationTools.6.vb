@@ -72,7 +72,7 @@ Partial Module CalibrationTools
 
             Do
 
-                newFilename = Trim(UCase(MessageBoxHelper.getFileNameByUser(AppContext.AppContext.DialogOwner,
+                newFilename = Trim(UCase(MessageBoxHelper.getFileNameByUser(AppContext.AppContext.MainForm,
                                                                             AppContext.AppContext.LanguageCode,
                                                                             AppContext.AppContext.MessageTable,
                                                                             MelriZaCommonModule.OperatorName,
@@ -89,7 +89,7 @@ Partial Module CalibrationTools
                 isValidName = FileModule.DisplayContainerNameIsOK(newFilename)
 
                 If Not isValidName Then
-                    Call MessageBoxHelper.MsgBoxEX(AppContext.AppContext.DialogOwner,
+                    Call MessageBoxHelper.MsgBoxEX(AppContext.AppContext.MainForm,
                                                    AppContext.AppContext.LanguageCode,
                                                    AppContext.AppContext.MessageTable,
                                                    MelriZaCommonModule.OperatorName,
@@ -104,7 +104,7 @@ Partial Module CalibrationTools
                     ' An existing folder is never reused here; the user is told and asked again
                     ' for a name.
                     If Directory.Exists(newDirectory) Then
-                        Call MessageBoxHelper.MsgBoxEX(AppContext.AppContext.DialogOwner,
+                        Call MessageBoxHelper.MsgBoxEX(AppContext.AppContext.MainForm,
                                                        AppContext.AppContext.LanguageCode,
                                                        AppContext.AppContext.MessageTable,
                                                        MelriZaCommonModule.OperatorName,
@@ -150,7 +150,7 @@ Partial Module CalibrationTools
 
             While 1
 
-                newFilename = Trim(UCase(MessageBoxHelper.getFileNameByUser(AppContext.AppContext.DialogOwner,
+                newFilename = Trim(UCase(MessageBoxHelper.getFileNameByUser(AppContext.AppContext.MainForm,
                                                                             AppContext.AppContext.LanguageCode,
                                                                             AppContext.AppContext.MessageTable,
                                                                             MelriZaCommonModule.OperatorName,
@@ -170,7 +170,7 @@ Partial Module CalibrationTools
 
             DBfilename = newFilename
             ' No is the default button, and any answer other than Yes abandons the save.
-            msgResult = MessageBoxHelper.MsgBoxEX(AppContext.AppContext.DialogOwner,
+            msgResult = MessageBoxHelper.MsgBoxEX(AppContext.AppContext.MainForm,
                                                   AppContext.AppContext.LanguageCode,
                                                   AppContext.AppContext.MessageTable,
                                                   MelriZaCommonModule.OperatorName,
@@ -194,7 +194,7 @@ Partial Module CalibrationTools
                 'check if the db has already been saved with the same name
                 If (File.Exists(newPath)) Then
                     ' Only an explicit No stops the overwrite.
-                    msgResult1 = MessageBoxHelper.MsgBoxEX(AppContext.AppContext.DialogOwner,
+                    msgResult1 = MessageBoxHelper.MsgBoxEX(AppContext.AppContext.MainForm,
                                                            AppContext.AppContext.LanguageCode,
                                                            AppContext.AppContext.MessageTable,
                                                            MelriZaCommonModule.OperatorName,
@@ -220,7 +220,7 @@ Partial Module CalibrationTools
             Else
 
                 If File.Exists(fileName) Then
-                    msgResult1 = MessageBoxHelper.MsgBoxEX(AppContext.AppContext.DialogOwner,
+                    msgResult1 = MessageBoxHelper.MsgBoxEX(AppContext.AppContext.MainForm,
                                                            AppContext.AppContext.LanguageCode,
                                                            AppContext.AppContext.MessageTable,
                                                            MelriZaCommonModule.OperatorName,

@@ -294,7 +294,7 @@ Partial Module CalibrationTools
                                     ' The CAN address is always read from the first transmitter,
                                     ' EcuTransmitters(0), whichever device the variable belongs
                                     ' to.
-                                    d_lm.EFIDtbTableRecordSet("CanAdr") = CStr(AppContext.AppContext.EcuTransmitters(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).AskBaseCANId_Application_IDEFI)
+                                    d_lm.EFIDtbTableRecordSet("CanAdr") = CStr(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).AskBaseCANId_Application_IDEFI)
                                 End If
 
                                 ' Range columns are added only when a range string is non-empty.

@@ -52,7 +52,7 @@ Partial Module CalibrationTools
 
         ' The catalog is reloaded before the name lookups below, which resolve database names
         ' through it.
-        AppContext.AppContext.DeviceCatalog.LoadDeviceList(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.DeviceAlterMode, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), False, True, False)
+        AppContext.AppContext.DeviceCatalog.LoadDeviceList(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), False, True, False)
 
         ' The poll timer stays off from here to the last line, so no tick fires while address
         ' tables and bindings are rebuilt.
@@ -88,7 +88,7 @@ Partial Module CalibrationTools
 
                     AppContext.AppContext.DeviceCatalog.MyReadXML_device_MACRO(AppContext.AppContext.MainForm,
                                                        AppContext.AppContext.RemoteDeviceManager,
-                                                       AppContext.AppContext.DeviceAlterMode,
+                                                       AppContext.AppContext.AlterDeviceMode,
                                                        MelriZaCommonModule.FormStates(j).update_controllo_da_vettore_DbDeviceDiverso.Dataset,
                                                        deviceNameBaseLocal,
                                                        readOk,
@@ -349,21 +349,21 @@ Partial Module CalibrationTools
                                                             ' ElfOriented reads below find the key. Only new
                                                             ' entries get StaticTableStartAddress initialised
                                                             ' here.
-                                                            If Not AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.ContainsKey(PrecDbMisBasePuro) Then
+                                                            If Not AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.ContainsKey(PrecDbMisBasePuro) Then
                                                                 strutt1 = New DeviceMapClass
-                                                                AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR.Add(PrecDbMisBasePuro, strutt1)
-                                                                AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(PrecDbMisBasePuro).StaticTableStartAddress.Initialize()
+                                                                AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Add(PrecDbMisBasePuro, strutt1)
+                                                                AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(PrecDbMisBasePuro).StaticTableStartAddress.Initialize()
                                                             End If
 
 
                                                             If MelriZaCommonModule.FormStates(ctr.windowindex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, ctr.DbMisCompleto_get, AppContext.AppContext.DeviceCatalog) Then
-                                                                AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(PrecDbMisBasePuro).SourceName = ""
-                                                                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, False, True, True, MelriZaCommonModule.FormStates(ctr.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(ctr.windowindex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, ctr.DbMisCompleto_get, PrecDbMisBasePuro)
+                                                                AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(PrecDbMisBasePuro).SourceName = ""
+                                                                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, False, True, True, MelriZaCommonModule.FormStates(ctr.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(ctr.windowindex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, ctr.DbMisCompleto_get, PrecDbMisBasePuro)
                                                                 ' ElfOriented is read after the properties load and
                                                                 ' picks the lookup key. ELF devices match on
                                                                 ' FactoryName and also require Validated = True;
                                                                 ' other devices match on TabAdr.
-                                                                ElfOrPrg = (AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(ctr.DbMisBasePuro_get)).ElfOriented
+                                                                ElfOrPrg = (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctr.DbMisBasePuro_get)).ElfOriented
                                                                 dtbMaster = MelriZaCommonModule.FormStates(ctr.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels")
                                                                 Dim myEncryptString As String
                                                                 myEncryptString = ""
@@ -482,7 +482,7 @@ Partial Module CalibrationTools
                                                                     ctr.DtbDescription(1) = dvwSorted(0).Item("DescL" & Trim(Str(1)))
                                                                     ctr.DtbChannelIndex = dvwSorted(0).Item("TabAdr") ' parte prima
                                                                     ctr.DtbNByte = dvwSorted(0).Item("NByte")
-                                                                    If (AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(ctr.DbMisBasePuro_get)).ElfOriented Then
+                                                                    If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctr.DbMisBasePuro_get)).ElfOriented Then
                                                                         ctr.VarAddressAndSize.VarSource.Type = AddressType.ELF_fixedAddress
                                                                         ctr.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible) = ctr.DtbNByte
                                                                     End If
@@ -532,7 +532,7 @@ Partial Module CalibrationTools
                                                                         Case 11, 13 ' IMAP ESCLUSI
 
                                                                         Case 6
-                                                                            If (AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(ctr.DbMisBasePuro_get)).ElfOriented Then
+                                                                            If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctr.DbMisBasePuro_get)).ElfOriented Then
                                                                                 ctr.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = ctr.DtbNByte
                                                                             End If
 
@@ -546,7 +546,7 @@ Partial Module CalibrationTools
 
                                                                         Case Else
 
-                                                                            If (AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(ctr.DbMisBasePuro_get)).ElfOriented Then
+                                                                            If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctr.DbMisBasePuro_get)).ElfOriented Then
                                                                                 ctr.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = ctr.DtbNByte
                                                                             End If
                                                                             ' Other types compare only scaling, unit and
@@ -615,7 +615,7 @@ Partial Module CalibrationTools
                                                                         ctr.DtbFormat = dvwSorted(0).Item("Format")
                                                                         ctr.DtbChannelIndex = dvwSorted(0).Item("TabAdr") ' parte prima
                                                                         ctr.DtbNByte = dvwSorted(0).Item("NByte")
-                                                                        If (AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(ctr.DbMisBasePuro_get)).ElfOriented Then
+                                                                        If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctr.DbMisBasePuro_get)).ElfOriented Then
                                                                             ctr.VarAddressAndSize.VarSource.Type = AddressType.ELF_fixedAddress
                                                                             ctr.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible) = ctr.DtbNByte
                                                                         End If
@@ -624,7 +624,7 @@ Partial Module CalibrationTools
 
                                                                             Case Else
 
-                                                                                If (AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(ctr.DbMisBasePuro_get)).ElfOriented Then
+                                                                                If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctr.DbMisBasePuro_get)).ElfOriented Then
                                                                                     ctr.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = ctr.DtbNByte
                                                                                 End If
 
@@ -643,7 +643,7 @@ Partial Module CalibrationTools
                                                         ' This runs for every control with a database name,
                                                         ' whether or not the table lookup above ran, and
                                                         ' always before the control is bound.
-                                                        ctr.VarAddressAndSize.RicalcolaIndirizzoASize(AppContext.AppContext.CommChannels(0).ECTCommObj, ctr.DbMisBasePuro_get, MelriZaCommonModule.IsGridVisible)
+                                                        ctr.VarAddressAndSize.RicalcolaIndirizzoASize(AppContext.AppContext.Devices(0).ECTCommObj, ctr.DbMisBasePuro_get, MelriZaCommonModule.IsGridVisible)
 
                                                         MelriZaCommonModule.ItemControllers(ctr.windowindex).BindControlVariable(True, ctr, -1, False, False, True)
                                                     End If
