@@ -146,15 +146,15 @@ Partial Public Class Controllo_tipo_CalibrationArray
         _dataModified = False
         IsDirty = False
         animation_requested = True
-        W7kHE9rWcbWLx9JQ3mTM.oGestione.FormStates(_currentIndex).Base.TabelType = 1
+        MelriZaCommonModule.FormStates(_currentIndex).Base.TabelType = 1
         LocalizeControls()
         SplitGridE3d.Panel2Collapsed = True
         SplitGridE2D.Panel2Collapsed = True
 
 
-        If Not W7kHE9rWcbWLx9JQ3mTM.oGestione.FormStates(_currentIndex).VirtualBP Then
-            W7kHE9rWcbWLx9JQ3mTM.oGestione.FormStates(_currentIndex).ReferenceChannelGraph = New OnTheFlyChannel(AppContext.AppContext.Devices(0).ECTCommObj)
-            W7kHE9rWcbWLx9JQ3mTM.oGestione.FormStates(_currentIndex).ReferenceChannelGraph.InitAsChannel("", Nothing, "", False, False)
+        If Not MelriZaCommonModule.FormStates(_currentIndex).VirtualBP Then
+            MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannelGraph = New OnTheFlyChannel(AppContext.AppContext.Devices(0).ECTCommObj)
+            MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannelGraph.InitAsChannel("", Nothing, "", False, False)
         End If
 
         MenuChecks.MenuItemChecks.DisattivaButton(ToolStripVettore.Items("BUTTON11"))
@@ -166,11 +166,11 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
         Dim Editor_Dynamic_Point As String = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Editor_Dynamic_Edit_Point", "Enabled", False)
         If Editor_Dynamic_Point = "1" Or Editor_Dynamic_Point = "-1" Then
-            W7kHE9rWcbWLx9JQ3mTM.oGestione.PreviousIndex = 1
+            MelriZaCommonModule.PreviousIndex = 1
         ElseIf Editor_Dynamic_Point = "0" Then
-            W7kHE9rWcbWLx9JQ3mTM.oGestione.PreviousIndex = 0
+            MelriZaCommonModule.PreviousIndex = 0
         Else
-            W7kHE9rWcbWLx9JQ3mTM.oGestione.PreviousIndex = 0
+            MelriZaCommonModule.PreviousIndex = 0
             AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Editor_Dynamic_Edit_Point", "Enabled", "0", False, False)
         End If
 

@@ -238,21 +238,21 @@ Partial Public Class Controllo_tipo_CalibrationArray
         'diversa a seconda se si tratta di valore del vettore oppure di una BP.
         If i = 0 Then
 
-            Scca = myECTWorkingSet.FormStates(_currentIndex).CalibrationArrayElementScaling1Object
-            SplitDataRow = myECTWorkingSet.FormStates(_currentIndex).CalibrationArrayElementBp1DataRow
-            SplitBpPrefix = myECTWorkingSet.FormStates(_currentIndex).CalibrationArrayElementBp1Prefix
+            Scca = MelriZaCommonModule.FormStates(_currentIndex).CalibrationArrayElementScaling1Object
+            SplitDataRow = MelriZaCommonModule.FormStates(_currentIndex).CalibrationArrayElementBp1DataRow
+            SplitBpPrefix = MelriZaCommonModule.FormStates(_currentIndex).CalibrationArrayElementBp1Prefix
 
         ElseIf k = 0 Then
             'UPGRADESCALEADDING
-            Scca = myECTWorkingSet.FormStates(_currentIndex).CalibrationArrayElementScaling2Object
-            SplitDataRow = myECTWorkingSet.FormStates(_currentIndex).CalibrationArrayElementBp2DataRow
-            SplitBpPrefix = myECTWorkingSet.FormStates(_currentIndex).CalibrationArrayElementBp2Prefix
+            Scca = MelriZaCommonModule.FormStates(_currentIndex).CalibrationArrayElementScaling2Object
+            SplitDataRow = MelriZaCommonModule.FormStates(_currentIndex).CalibrationArrayElementBp2DataRow
+            SplitBpPrefix = MelriZaCommonModule.FormStates(_currentIndex).CalibrationArrayElementBp2Prefix
 
 
         Else
             'UPGRADESCALEADDING
-            Scca = myECTWorkingSet.FormStates(_currentIndex).CalibrationArrayElementScalingVObject
-            SplitDataRow = myECTWorkingSet.FormStates(_currentIndex).CalibrationArrayElementValuesDataRow
+            Scca = MelriZaCommonModule.FormStates(_currentIndex).CalibrationArrayElementScalingVObject
+            SplitDataRow = MelriZaCommonModule.FormStates(_currentIndex).CalibrationArrayElementValuesDataRow
             SplitBpPrefix = "Var_"
 
         End If
@@ -260,7 +260,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
         ' The type always comes from the values data row, even when a breakpoint header is being
         ' labelled.
-        Select Case CInt(myECTWorkingSet.FormStates(_currentIndex).CalibrationArrayElementValuesDataRow.Item("Type"))
+        Select Case CInt(MelriZaCommonModule.FormStates(_currentIndex).CalibrationArrayElementValuesDataRow.Item("Type"))
             Case 7, 8, 67, 68
 
                 ' The header shows only the upper end of its interval, and the tooltip shows the
@@ -532,9 +532,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
         ' Shared-axis, virtual and equispaced breakpoints are never checked for repeats, so
         ' nothing is hidden or greyed for them.
-        If myECTWorkingSet.FormStates(_currentIndex).CalibrationSharedAxesBased Then Exit Sub
-        If myECTWorkingSet.FormStates(_currentIndex).VirtualBP Then Exit Sub
-        dr = myECTWorkingSet.FormStates(_currentIndex).CalibrationArrayElementValuesDataRow
+        If MelriZaCommonModule.FormStates(_currentIndex).CalibrationSharedAxesBased Then Exit Sub
+        If MelriZaCommonModule.FormStates(_currentIndex).VirtualBP Then Exit Sub
+        dr = MelriZaCommonModule.FormStates(_currentIndex).CalibrationArrayElementValuesDataRow
 
 
         'se è un breakpoint fissato è inutile eseguire la verifica
@@ -550,7 +550,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
         SetRowVisible(1, True)
 
-        If myECTWorkingSet.NextIndex = 0 Then
+        If MelriZaCommonModule.NextIndex = 0 Then
             SetRowVisible(1, True)
         Else
             SetGridRowForeColor(1, Color.Black, 1)
@@ -570,7 +570,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 ' black, and ActiveRowIndex ends on it.
                 If mMyBP.Vettore_visualizzato(0, iR, 0) = tmpCriterio Then ' Controllo le cose visualizzate.
 
-                    If myECTWorkingSet.NextIndex = 0 Then
+                    If MelriZaCommonModule.NextIndex = 0 Then
                         SetRowVisible(iR - 1, False)
                         SetRowVisible(iR, True)
                     Else
@@ -598,7 +598,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                 Else
                     'Qua trovo due bp che potevano sembrare uguali ma non lo sono.
-                    If myECTWorkingSet.NextIndex = 0 Then
+                    If MelriZaCommonModule.NextIndex = 0 Then
 
                         SetRowVisible(iR, True)
                     Else
@@ -629,7 +629,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
         tmpCriterio = mMyBP.Vettore_visualizzato(0, 0, 1)
 
-        If myECTWorkingSet.NextIndex = 0 Then
+        If MelriZaCommonModule.NextIndex = 0 Then
             SetColumnVisible(1, True)
         Else
             ' Column greying starts at ActiveRowIndex, so rows above the active one keep their
@@ -647,7 +647,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 If mMyBP.Vettore_visualizzato(0, 0, iC) = tmpCriterio Then
                     'sono uguali
 
-                    If myECTWorkingSet.NextIndex = 0 Then
+                    If MelriZaCommonModule.NextIndex = 0 Then
                         SetColumnVisible(iC - 1, False)
                         SetColumnVisible(iC, True)
                     Else
@@ -675,7 +675,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 Else
                     'Qua trovo due bp che potevano sembrare uguali ma non lo sono.
 
-                    If myECTWorkingSet.NextIndex = 0 Then
+                    If MelriZaCommonModule.NextIndex = 0 Then
                         SetColumnVisible(iC, True)
                     Else
                         SetGridColForeColor(iC, Color.Black, ActiveRowIndex)
@@ -768,9 +768,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
     Private Sub UpdateToolbarVisibility()
         '******************Gestione Read Only****************
         '13.02.00()
-        SetToolbarItemVisibility(ToolStripVettore.Items.Item("BUTTON01"), (Not myECTWorkingSet.FormStates(_currentIndex).Base.ReadOnlyFlag And Not myECTWorkingSet.FormStates(_currentIndex).Frozen))
-        SetToolbarItemVisibility(ToolStripVettore.Items.Item("BUTTON02"), (Not myECTWorkingSet.FormStates(_currentIndex).Base.ReadOnlyFlag And Not myECTWorkingSet.FormStates(_currentIndex).Frozen))
-        SetToolbarItemVisibility(ToolStripVettore.Items.Item("BUTTON03"), (Not myECTWorkingSet.FormStates(_currentIndex).Base.ReadOnlyFlag And Not myECTWorkingSet.FormStates(_currentIndex).Frozen))
+        SetToolbarItemVisibility(ToolStripVettore.Items.Item("BUTTON01"), (Not MelriZaCommonModule.FormStates(_currentIndex).Base.ReadOnlyFlag And Not MelriZaCommonModule.FormStates(_currentIndex).Frozen))
+        SetToolbarItemVisibility(ToolStripVettore.Items.Item("BUTTON02"), (Not MelriZaCommonModule.FormStates(_currentIndex).Base.ReadOnlyFlag And Not MelriZaCommonModule.FormStates(_currentIndex).Frozen))
+        SetToolbarItemVisibility(ToolStripVettore.Items.Item("BUTTON03"), (Not MelriZaCommonModule.FormStates(_currentIndex).Base.ReadOnlyFlag And Not MelriZaCommonModule.FormStates(_currentIndex).Frozen))
 
         ' BUTTON03 is always left disabled, even when visible.
         SetToolbarItemEnable(ToolStripVettore.Items.Item("BUTTON03"), False)

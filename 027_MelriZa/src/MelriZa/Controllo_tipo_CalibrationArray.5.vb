@@ -90,13 +90,13 @@ Partial Public Class Controllo_tipo_CalibrationArray
                     ' Selection changes are blocked from here until the edit is applied or
                     ' rejected. This keeps the indexes prepared by Grid_Key_Filter_Edit_Data_ready
                     ' pointing at the same cell while the service runs.
-                    TimeStp.FormStates(_currentIndex).selchange_proibito = True
+                    MelriZaCommonModule.FormStates(_currentIndex).selchange_proibito = True
 
                     ' Start from an empty array (upper bound -1), so CreaTabella0Based fills it
                     ' from scratch rather than appending to an older table.
                     ReDim starting_array_0based(-1)
 
-                    Call CreaTabella0Based(starting_array_0based, TimeStp.FormStates(_currentIndex).Base.num_bytes_tabella)
+                    Call CreaTabella0Based(starting_array_0based, MelriZaCommonModule.FormStates(_currentIndex).Base.num_bytes_tabella)
 
                     ' The service receives an empty change list on each call. Nothing from a
                     ' previous button press carries over.
@@ -106,7 +106,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                     ' _dataModified. It is written back only after an accepted edit.
                     local_data_modified = _dataModified
 
-                    AppContext.AppContext.GridFilterService.InizializzaDati(0, TimeStp.FormStates(_currentIndex).Base, modified_byte_list_array, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, myOwnDeviceDescriptor, AppContext.AppContext.DatiDaConfCSV, AppContext.AppContext.LoadedCsv, TimeStp.OperatorName, CInt(TimeStp.ThresholdLevel), MyContentClass, starting_array_0based, local_data_modified, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(TimeStp.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, GetRowCount2(), GetColumnCount2(), myOwnDeviceDescriptor.Bp2Count, myOwnDeviceDescriptor.Bp1Count, IsRefreshing, TimeStp.NextIndex, TimeStp.FormStates(_currentIndex).CalibrazionePassaggio)
+                    AppContext.AppContext.GridFilterService.InizializzaDati(0, MelriZaCommonModule.FormStates(_currentIndex).Base, modified_byte_list_array, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, myOwnDeviceDescriptor, AppContext.AppContext.DatiDaConfCSV, AppContext.AppContext.LoadedCsv, MelriZaCommonModule.OperatorName, CInt(MelriZaCommonModule.ThresholdLevel), MyContentClass, starting_array_0based, local_data_modified, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, GetRowCount2(), GetColumnCount2(), myOwnDeviceDescriptor.Bp2Count, myOwnDeviceDescriptor.Bp1Count, IsRefreshing, MelriZaCommonModule.NextIndex, MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio)
 
                     ' The edit only counts when the filter returns True. Otherwise
                     ' local_data_modified is dropped, so _dataModified and the table stay as they
@@ -126,7 +126,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                     End If
 
 
-                    TimeStp.FormStates(_currentIndex).selchange_proibito = False
+                    MelriZaCommonModule.FormStates(_currentIndex).selchange_proibito = False
 
                 End If
 
@@ -164,17 +164,17 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                 If Grid_Key_Filter_Edit_Data_ready(_currentIndex, -1, -1, y, z, s__taccia_1, val_BP01_1, val_BP01_2, s_BP01_taccia_1, s_BP01_taccia_2, s_BP01_taccia_3, ind_BP01_taccia, val_BP02_1, val_BP02_2, s__taccia_BP02_1, s__taccia_BP02_2, s__taccia_BP02_3, eur_unit_per_msvv_BP02_array, s__taccia_BP03_1, s__taccia_BP03_2, s__taccia_BP03_3, dblVal_BP03_array) Then
 
-                    TimeStp.FormStates(_currentIndex).selchange_proibito = True
+                    MelriZaCommonModule.FormStates(_currentIndex).selchange_proibito = True
 
                     ReDim starting_array_0based(-1)
 
-                    Call CreaTabella0Based(starting_array_0based, TimeStp.FormStates(_currentIndex).Base.num_bytes_tabella)
+                    Call CreaTabella0Based(starting_array_0based, MelriZaCommonModule.FormStates(_currentIndex).Base.num_bytes_tabella)
 
                     ReDim modified_byte_list_array(-1)
 
                     local_data_modified = _dataModified
 
-                    AppContext.AppContext.GridFilterService.InizializzaDati(0, TimeStp.FormStates(_currentIndex).Base, modified_byte_list_array, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, myOwnDeviceDescriptor, AppContext.AppContext.DatiDaConfCSV, AppContext.AppContext.LoadedCsv, TimeStp.OperatorName, CInt(TimeStp.ThresholdLevel), MyContentClass, starting_array_0based, local_data_modified, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(TimeStp.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, GetRowCount2(), GetColumnCount2(), myOwnDeviceDescriptor.Bp2Count, myOwnDeviceDescriptor.Bp1Count, IsRefreshing, TimeStp.NextIndex, TimeStp.FormStates(_currentIndex).CalibrazionePassaggio)
+                    AppContext.AppContext.GridFilterService.InizializzaDati(0, MelriZaCommonModule.FormStates(_currentIndex).Base, modified_byte_list_array, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, myOwnDeviceDescriptor, AppContext.AppContext.DatiDaConfCSV, AppContext.AppContext.LoadedCsv, MelriZaCommonModule.OperatorName, CInt(MelriZaCommonModule.ThresholdLevel), MyContentClass, starting_array_0based, local_data_modified, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, GetRowCount2(), GetColumnCount2(), myOwnDeviceDescriptor.Bp2Count, myOwnDeviceDescriptor.Bp1Count, IsRefreshing, MelriZaCommonModule.NextIndex, MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio)
 
                     If AppContext.AppContext.GridFilterService.Grid_key_filter(AppContext.AppContext.LastKey, IsDirty, 6, y, z, s__taccia_1, val_BP01_1, val_BP01_2, s_BP01_taccia_1, s_BP01_taccia_2, s_BP01_taccia_3, ind_BP01_taccia, val_BP02_1, val_BP02_2, s__taccia_BP02_1, s__taccia_BP02_2, s__taccia_BP02_3, eur_unit_per_msvv_BP02_array, s__taccia_BP03_1, s__taccia_BP03_2, s__taccia_BP03_3, dblVal_BP03_array, correzione_assoluta_valore, correzione_percentuale_valore, Valore_input_diretto) Then
 
@@ -188,7 +188,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                     End If
 
 
-                    TimeStp.FormStates(_currentIndex).selchange_proibito = False
+                    MelriZaCommonModule.FormStates(_currentIndex).selchange_proibito = False
 
                 End If
 
@@ -226,17 +226,17 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                 If Grid_Key_Filter_Edit_Data_ready(_currentIndex, -1, -1, y, z, s__taccia_1, val_BP01_1, val_BP01_2, s_BP01_taccia_1, s_BP01_taccia_2, s_BP01_taccia_3, ind_BP01_taccia, val_BP02_1, val_BP02_2, s__taccia_BP02_1, s__taccia_BP02_2, s__taccia_BP02_3, eur_unit_per_msvv_BP02_array, s__taccia_BP03_1, s__taccia_BP03_2, s__taccia_BP03_3, dblVal_BP03_array) Then
 
-                    TimeStp.FormStates(_currentIndex).selchange_proibito = True
+                    MelriZaCommonModule.FormStates(_currentIndex).selchange_proibito = True
 
                     ReDim starting_array_0based(-1)
 
-                    Call CreaTabella0Based(starting_array_0based, TimeStp.FormStates(_currentIndex).Base.num_bytes_tabella)
+                    Call CreaTabella0Based(starting_array_0based, MelriZaCommonModule.FormStates(_currentIndex).Base.num_bytes_tabella)
 
                     ReDim modified_byte_list_array(-1)
 
                     local_data_modified = _dataModified
 
-                    AppContext.AppContext.GridFilterService.InizializzaDati(0, TimeStp.FormStates(_currentIndex).Base, modified_byte_list_array, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, myOwnDeviceDescriptor, AppContext.AppContext.DatiDaConfCSV, AppContext.AppContext.LoadedCsv, TimeStp.OperatorName, CInt(TimeStp.ThresholdLevel), MyContentClass, starting_array_0based, local_data_modified, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(TimeStp.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, GetRowCount2(), GetColumnCount2(), myOwnDeviceDescriptor.Bp2Count, myOwnDeviceDescriptor.Bp1Count, IsRefreshing, TimeStp.NextIndex, TimeStp.FormStates(_currentIndex).CalibrazionePassaggio)
+                    AppContext.AppContext.GridFilterService.InizializzaDati(0, MelriZaCommonModule.FormStates(_currentIndex).Base, modified_byte_list_array, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, myOwnDeviceDescriptor, AppContext.AppContext.DatiDaConfCSV, AppContext.AppContext.LoadedCsv, MelriZaCommonModule.OperatorName, CInt(MelriZaCommonModule.ThresholdLevel), MyContentClass, starting_array_0based, local_data_modified, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, GetRowCount2(), GetColumnCount2(), myOwnDeviceDescriptor.Bp2Count, myOwnDeviceDescriptor.Bp1Count, IsRefreshing, MelriZaCommonModule.NextIndex, MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio)
 
                     ' BUTTON03 and BUTTON303 follow the same edit path. They differ only in the
                     ' code passed to Grid_key_filter: 8 for BUTTON303, 1 otherwise.
@@ -258,7 +258,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                     End If
 
 
-                    TimeStp.FormStates(_currentIndex).selchange_proibito = False
+                    MelriZaCommonModule.FormStates(_currentIndex).selchange_proibito = False
 
                 End If
 
@@ -275,10 +275,10 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                             ' SymbolClearingStatus makes the clearing happen once. Later presses
                             ' skip the chart work until something resets the flag.
-                            If (TimeStp.FormStates(_currentIndex).SymbolClearingStatus = False) Then
+                            If (MelriZaCommonModule.FormStates(_currentIndex).SymbolClearingStatus = False) Then
 
-                                TimeStp.FormStates(_currentIndex).SymbolClearingStatus = True
-                                TimeStp.FormStates(_currentIndex).LastDato_Graph = "no"
+                                MelriZaCommonModule.FormStates(_currentIndex).SymbolClearingStatus = True
+                                MelriZaCommonModule.FormStates(_currentIndex).LastDato_Graph = "no"
 
                                 StripGrafico.Labels.Item(0).Text = ""
                                 StripGrafico.Labels.Item(0).Visible = False
@@ -290,7 +290,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                                         ' The first constant line on this axis is kept and only
                                         ' moved, 1000 below AssexGraficoMin. For example, a
                                         ' minimum of 20 places it at -980.
-                                        CType(StripGrafico.Charts(0).Axis(CType(2, StandardAxis)).ConstLines(0), Nevron.Chart.NAxisConstLine).Value = TimeStp.FormStates(_currentIndex).AssexGraficoMin - 1000
+                                        CType(StripGrafico.Charts(0).Axis(CType(2, StandardAxis)).ConstLines(0), Nevron.Chart.NAxisConstLine).Value = MelriZaCommonModule.FormStates(_currentIndex).AssexGraficoMin - 1000
 
                                     End If
 
@@ -350,16 +350,16 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                     If (win_class.TwoDChartType > 0) Then
 
-                        If (TimeStp.FormStates(_currentIndex).SymbolClearingStatus = False) Then
+                        If (MelriZaCommonModule.FormStates(_currentIndex).SymbolClearingStatus = False) Then
 
-                            TimeStp.FormStates(_currentIndex).SymbolClearingStatus = True
-                            TimeStp.FormStates(_currentIndex).LastDato_Graph = "no"
+                            MelriZaCommonModule.FormStates(_currentIndex).SymbolClearingStatus = True
+                            MelriZaCommonModule.FormStates(_currentIndex).LastDato_Graph = "no"
                             ' Beyond what BUTTON23 clears, this also drops the remembered grid
                             ' values and cell. It clears label 1, whereas BUTTON23 clears label 0.
-                            TimeStp.FormStates(_currentIndex).LastDato1_Grid = ""
-                            TimeStp.FormStates(_currentIndex).LastDato2_Grid = ""
-                            TimeStp.FormStates(_currentIndex).Lastr_trovato = 0
-                            TimeStp.FormStates(_currentIndex).Lastc_trovato = 0
+                            MelriZaCommonModule.FormStates(_currentIndex).LastDato1_Grid = ""
+                            MelriZaCommonModule.FormStates(_currentIndex).LastDato2_Grid = ""
+                            MelriZaCommonModule.FormStates(_currentIndex).Lastr_trovato = 0
+                            MelriZaCommonModule.FormStates(_currentIndex).Lastc_trovato = 0
 
                             StripGrafico.Labels.Item(1).Text = ""
                             StripGrafico.Labels.Item(1).Visible = False
@@ -368,7 +368,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                                 If (StripGrafico.Charts(0).Axis(CType(2, StandardAxis)).ConstLines.Count > 0) Then
 
-                                    CType(StripGrafico.Charts(0).Axis(CType(2, StandardAxis)).ConstLines(0), Nevron.Chart.NAxisConstLine).Value = TimeStp.FormStates(_currentIndex).AssexGraficoMin - 1000
+                                    CType(StripGrafico.Charts(0).Axis(CType(2, StandardAxis)).ConstLines(0), Nevron.Chart.NAxisConstLine).Value = MelriZaCommonModule.FormStates(_currentIndex).AssexGraficoMin - 1000
 
                                 End If
 
@@ -392,10 +392,10 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                     ' Forget the last found cell and values, so tracking starts with nothing
                     ' remembered.
-                    TimeStp.FormStates(_currentIndex).LastDato1_Grid = ""
-                    TimeStp.FormStates(_currentIndex).LastDato2_Grid = ""
-                    TimeStp.FormStates(_currentIndex).Lastr_trovato = 0
-                    TimeStp.FormStates(_currentIndex).Lastc_trovato = 0
+                    MelriZaCommonModule.FormStates(_currentIndex).LastDato1_Grid = ""
+                    MelriZaCommonModule.FormStates(_currentIndex).LastDato2_Grid = ""
+                    MelriZaCommonModule.FormStates(_currentIndex).Lastr_trovato = 0
+                    MelriZaCommonModule.FormStates(_currentIndex).Lastc_trovato = 0
 
                     MenuChecks.MenuItemChecks.CheckItem(ToolStripVettore.Items("BUTTON20"))
 

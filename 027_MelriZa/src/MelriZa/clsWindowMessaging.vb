@@ -37,18 +37,18 @@ Public Class clsWindowMessaging
                 ' On any suspend or standby query or notice, this keeps whether the grid was
                 ' visible. The value stays until the next suspend or standby message.
                 If (m.WParam.ToInt32() = PBT_APMQUERYSUSPEND) OrElse (m.WParam.ToInt32() = PBT_APMQUERYSTANDBY) OrElse (m.WParam.ToInt32() = PBT_APMSUSPEND) OrElse (m.WParam.ToInt32() = PBT_APMSTANDBY) Then
-                    bFirstTimeMinimizedWindows = AppState.IsGridVisible
+                    bFirstTimeMinimizedWindows = MelriZaCommonModule.IsGridVisible
                 End If
                 If (m.WParam.ToInt32() = PBT_APMRESUMESTANDBY) OrElse (m.WParam.ToInt32() = PBT_APMRESUMESUSPEND) Then
                     ' The flag starts False, so a resume with no earlier suspend notice changes
                     ' nothing.
                     If bFirstTimeMinimizedWindows Then
-                        AppState.LeftBound = 10
+                        MelriZaCommonModule.LeftBound = 10
                         AppContext.AppContext.gFrmPrincipalS.CommunicationLineEnabled = False
                     End If
                 End If
             Case CommonModuleAC.WM_ECTDN_STORE_CURRENT_WORKSPACE_IN_REGISTRY
-                AppState.AutoScroll = True
+                MelriZaCommonModule.AutoScroll = True
             Case CommonModuleAC.WM_ECTDN_CLEAR_CALIBRATION_PASSWORD
                 ' The raw parameters are stored together with the caller flag so the receiver can
                 ' tell the request came by message. The protection string is reset to empty each
@@ -70,7 +70,7 @@ Public Class clsWindowMessaging
                 If Not (m.WParam.ToInt32() = DisplayWindowHelper.GetCurrentWindowId()) Then
                     If m.LParam.ToInt32() = 1 Then
                         'TO AVOID RECURSIVE CALL
-                        AppState.IsLoaded = True
+                        MelriZaCommonModule.IsLoaded = True
 
                     End If
 
@@ -82,7 +82,7 @@ Public Class clsWindowMessaging
                 If Not (m.WParam.ToInt32() = DisplayWindowHelper.GetCurrentWindowId()) Then
                     If m.LParam.ToInt32() = 1 Then
                         'TO AVOID RECURSIVE CALL
-                        AppState.IsLoaded = False
+                        MelriZaCommonModule.IsLoaded = False
 
                     End If
                 End If
@@ -90,20 +90,20 @@ Public Class clsWindowMessaging
                 ' Only WParam 1 and 0 are handled. Any other value leaves LeftBound and the
                 ' communication line unchanged.
                 If m.WParam.ToInt32() = 1 Then
-                    AppState.LeftBound = 1
+                    MelriZaCommonModule.LeftBound = 1
                     AppContext.AppContext.gFrmPrincipalS.CommunicationLineEnabled = False
                 ElseIf m.WParam.ToInt32() = 0 Then
-                    AppState.LeftBound = 2
+                    MelriZaCommonModule.LeftBound = 2
                     AppContext.AppContext.gFrmPrincipalS.CommunicationLineEnabled = False
                 End If
             Case CommonModuleAC.WM_ECTDN_LANGUAGE
-                AppState.IsConnected = True
+                MelriZaCommonModule.IsConnected = True
                 ' CShort throws OverflowException if WParam is outside -32768..32767.
-                AppState.DeviceCode = CShort(m.WParam.ToInt32())
+                MelriZaCommonModule.DeviceCode = CShort(m.WParam.ToInt32())
             Case CommonModuleAC.WM_ECTDN_WINDOWSTATE
-                AppState.IsProcessing = True
+                MelriZaCommonModule.IsProcessing = True
                 ' CShort throws OverflowException if WParam is outside -32768..32767.
-                AppState.StatusCode = CShort(m.WParam.ToInt32())
+                MelriZaCommonModule.StatusCode = CShort(m.WParam.ToInt32())
 
             Case WM_COPYDATA
                 Dim CDS As MessageModule.COPYDATASTRUCT = New MessageModule.COPYDATASTRUCT
@@ -125,9 +125,9 @@ Public Class clsWindowMessaging
                             ' Copy the data from unmanaged memory to a managed array.
                             Marshal.Copy(CDS.lpData, myBytes, 0, CDS.cbData)
 
-                            AppState.CalibrationData.FromByteArray(myBytes)
+                            MelriZaCommonModule.CalibrationData.FromByteArray(myBytes)
                         End If
-                        AppState.IsCalibrationOpen = True
+                        MelriZaCommonModule.IsCalibrationOpen = True
 
                     Case I_VALUE_FOR_CUSTOM_MESSAGE_FROM_WCF_TO_EASY_READER
                         ' Specify the type so we marshal the right bits.
@@ -140,20 +140,20 @@ Public Class clsWindowMessaging
                             ' Copy the data from unmanaged memory to a managed array.
                             Marshal.Copy(ExMess.lpData, myBytes, 0, ExMess.cbData)
 
-                            AppState.CalibrationData.FromByteArray(myBytes)
+                            MelriZaCommonModule.CalibrationData.FromByteArray(myBytes)
                         End If
-                        AppState.ShowGridLines = True
+                        MelriZaCommonModule.ShowGridLines = True
 
 
                 End Select
 
             Case CommonModuleAC.WM_ECTDN_RESET_DEVICE_LIST
-                AppState.IsPrintPreview = True
+                MelriZaCommonModule.IsPrintPreview = True
             Case CommonModuleAC.WM_ECTDN_RESET_MAIN_DEVICE
-                AppState.IsImporting = True
+                MelriZaCommonModule.IsImporting = True
             Case CommonModuleAC.WM_ECTDN_RELOAD_DEVICE
                 'ETECT4-703
-                AppState.Reload_Current_Device_new = True
+                MelriZaCommonModule.Reload_Current_Device_new = True
                 'ETECT4-703
 
             Case CommonModuleAC.WM_ECTDN_CLOSE
@@ -161,40 +161,40 @@ Public Class clsWindowMessaging
 
             Case CommonModuleAC.WM_ECTDN_NOTIFY_REQUEST
                 'avvisa quando sta per chiudere e esistono impianti da preservare: qua si va a controllare se anche gli altri display sono tutti pronti e fare o meno il close
-                AppState.ProgressValue = 1
+                MelriZaCommonModule.ProgressValue = 1
 
             Case CommonModuleAC.WM_ECTDN_CEILING
-                AppState.IsSaved = True
-                AppState.SelectedRow = m.WParam.ToInt32()
+                MelriZaCommonModule.IsSaved = True
+                MelriZaCommonModule.SelectedRow = m.WParam.ToInt32()
 
             Case CommonModuleAC.WM_ECTDN_ALIGN_TOP
-                AppState.IsChanged = True
-                AppState.SelectedColumn = m.WParam.ToInt32()
+                MelriZaCommonModule.IsChanged = True
+                MelriZaCommonModule.SelectedColumn = m.WParam.ToInt32()
 
             Case CommonModuleAC.WM_ECTDN_ALIGN_LEFT
-                AppState.HasFocus = True
-                AppState.FocusedIndex = m.WParam.ToInt32()
+                MelriZaCommonModule.HasFocus = True
+                MelriZaCommonModule.FocusedIndex = m.WParam.ToInt32()
 
             Case CommonModuleAC.WM_ECTDN_ALIGN_HEIGHT
-                AppState.IsCollapsed = True
-                AppState.ZoomLevel = m.WParam.ToInt32()
+                MelriZaCommonModule.IsCollapsed = True
+                MelriZaCommonModule.ZoomLevel = m.WParam.ToInt32()
 
             Case CommonModuleAC.WM_ECTDN_ALIGN_WIDTH
-                AppState.IsHighlighted = True
-                AppState.HistoryIndex = m.WParam.ToInt32()
+                MelriZaCommonModule.IsHighlighted = True
+                MelriZaCommonModule.HistoryIndex = m.WParam.ToInt32()
 
                 'Aumento performance Grid Calibrazione ETECT4-891
             Case CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONGRAPHICPARAMETERCHANGED
-                AppState.IsSelectedAll = True
+                MelriZaCommonModule.IsSelectedAll = True
 
             Case CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONBPVISIBILITYCHANGED
-                AppState.IsLocked2 = True
+                MelriZaCommonModule.IsLocked2 = True
 
             Case CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONDYNAMICEDITPOINTCHANGED
-                AppState.IsHidden = True
+                MelriZaCommonModule.IsHidden = True
 
             Case CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONCONFIRMATIONSCHANGED
-                AppState.IsTimerRunning = True
+                MelriZaCommonModule.IsTimerRunning = True
 
 
 

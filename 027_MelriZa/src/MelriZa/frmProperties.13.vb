@@ -34,7 +34,7 @@ Partial Public Class frmProperties
                     memoria = "*" & Trim(Str(FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex))
                 Case ECTConst.AddressType.Numeric
                     ' Numeric addresses are shown in hex, so 4096 appears as "0x1000".
-                    memoria = "0x" & Hex(FormController.ActiveControl.VarAddressAndSize.VarSource.FullAddressProperty(LavoroTLN.IsGridVisible).ReadOnlyAddressValue)
+                    memoria = "0x" & Hex(FormController.ActiveControl.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue)
                 Case ECTConst.AddressType.Factory
                     memoria = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
             End Select
@@ -50,7 +50,7 @@ Partial Public Class frmProperties
             ' index is clamped to 0..7. A size of 1 picks item 0, a size of 0 or less also picks
             ' item 0, and 12 picks item 7. The row's combo needs at least eight items, or the
             ' lookup throws and the cell keeps its previous value.
-            Dim Tipo As Integer = FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(LavoroTLN.IsGridVisible) - 1
+            Dim Tipo As Integer = FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) - 1
             If Tipo < 0 Then Tipo = 0
             If Tipo > 7 Then Tipo = 7
             ' A combo cell's value must be one of its own items, so the value is copied from Items
@@ -148,7 +148,7 @@ Partial Public Class frmProperties
         Try
             ' Rows 0, 2, 4, 6 and 8 come from LavoroTLN, not from the active control. Colours go
             ' into the cell's BackColor, not its Value.
-            _appearanceGrid.Rows(0).Cells(_valueColumn).Value = StringaFonte(LavoroTLN.BaseFont)
+            _appearanceGrid.Rows(0).Cells(_valueColumn).Value = StringaFonte(MelriZaCommonModule.BaseFont)
         Catch ex As System.Exception
             SuperDebugPrint(ex.Message)
         End Try
@@ -157,7 +157,7 @@ Partial Public Class frmProperties
         _appearanceGrid.Rows(0).Visible = False
 
         Try
-            _appearanceGrid.Rows(2).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(LavoroTLN.MarginLeft)
+            _appearanceGrid.Rows(2).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.MarginLeft)
         Catch ex As System.Exception
             SuperDebugPrint(ex.Message)
         End Try
@@ -165,7 +165,7 @@ Partial Public Class frmProperties
         _appearanceGrid.Rows(2).Visible = True
 
         Try
-            _appearanceGrid.Rows(4).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(LavoroTLN.MarginTop)
+            _appearanceGrid.Rows(4).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.MarginTop)
         Catch ex As System.Exception
             SuperDebugPrint(ex.Message)
         End Try
@@ -173,7 +173,7 @@ Partial Public Class frmProperties
         _appearanceGrid.Rows(4).Visible = True
 
         Try
-            _appearanceGrid.Rows(6).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(LavoroTLN.PageWidth)
+            _appearanceGrid.Rows(6).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.PageWidth)
         Catch ex As System.Exception
             SuperDebugPrint(ex.Message)
         End Try
@@ -181,7 +181,7 @@ Partial Public Class frmProperties
         _appearanceGrid.Rows(6).Visible = True
 
         Try
-            _appearanceGrid.Rows(8).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(LavoroTLN.PageHeight)
+            _appearanceGrid.Rows(8).Cells(_valueColumn).Style.BackColor = GetNETColorFromInt(MelriZaCommonModule.PageHeight)
         Catch ex As System.Exception
             SuperDebugPrint(ex.Message)
         End Try

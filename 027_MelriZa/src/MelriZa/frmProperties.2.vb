@@ -33,17 +33,17 @@ Partial Public Class frmProperties
     Public Sub Apply_gen(ByVal closethewindow As Boolean)
         Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
         Verifica_Se_Controdamodificare_is_cambiato_e_Aggiorna_finestra(CalibrationTools.GetActiveWindowIndex())
-        dispMan.ItemControllers(CalibrationTools.GetActiveWindowIndex()).ClearControls()
-        For Each ctrlW As CtrlWinClass In dispMan.ControlCache(CalibrationTools.GetActiveWindowIndex()).Values
+        MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).ClearControls()
+        For Each ctrlW As CtrlWinClass In MelriZaCommonModule.ControlCache(CalibrationTools.GetActiveWindowIndex()).Values
             If ctrlW.CtrlAggiornabile And ctrlW.Selected Then
                 Select Case ctrlW.tipo
                     Case 6
-                        If dispMan.FormStates(ctrlW.windowindex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, ctrlW.DbMisCompleto_get, AppContext.AppContext.DeviceCatalog) Then
+                        If MelriZaCommonModule.FormStates(ctrlW.windowindex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, ctrlW.DbMisCompleto_get, AppContext.AppContext.DeviceCatalog) Then
                             SuperDebugPrint(ctrlW.CorrectionTypeDaDDBReadOnly)
                             ' Per-control rebuild runs only when the database switch succeeded and
                             ' more than one control is selected.
-                            If dispMan.ItemControllers(CalibrationTools.GetActiveWindowIndex()).CountSelected() > 1 Then
-                                dispMan.ItemControllers(CalibrationTools.GetActiveWindowIndex()).AggCtrlPerCtrlSpez(True, ctrlW, -1, False, True, True)
+                            If MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).CountSelected() > 1 Then
+                                MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).AggCtrlPerCtrlSpez(True, ctrlW, -1, False, True, True)
                             End If
                         End If
 
@@ -51,10 +51,10 @@ Partial Public Class frmProperties
                         ' recalculated for a selected type 6 control.
                         KnobController.RecalculateKnobRange(CalibrationTools.GetActiveWindowIndex(), ctrlW)
                     Case 5
-                        If dispMan.FormStates(ctrlW.windowindex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, ctrlW.DbMisCompleto_get, AppContext.AppContext.DeviceCatalog) Then
+                        If MelriZaCommonModule.FormStates(ctrlW.windowindex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, ctrlW.DbMisCompleto_get, AppContext.AppContext.DeviceCatalog) Then
                             SuperDebugPrint(ctrlW.CorrectionTypeDaDDBReadOnly)
-                            If dispMan.ItemControllers(CalibrationTools.GetActiveWindowIndex()).CountSelected() > 1 Then
-                                dispMan.ItemControllers(CalibrationTools.GetActiveWindowIndex()).AggCtrlPerCtrlSpez(True, ctrlW, -1, False, True, True)
+                            If MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).CountSelected() > 1 Then
+                                MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).AggCtrlPerCtrlSpez(True, ctrlW, -1, False, True, True)
                             End If
                         End If
 
@@ -63,7 +63,7 @@ Partial Public Class frmProperties
             End If
         Next
         ridefinisci_properties_da_controdamodificare(CalibrationTools.GetActiveWindowIndex(), False)
-        dispMan.ItemControllers(CalibrationTools.GetActiveWindowIndex()).UpdateStatusItems()
+        MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).UpdateStatusItems()
 
         If closethewindow Then
             qIvtJsrW8v5l3pMirm7C.FormController.HideForm(True)
@@ -73,12 +73,12 @@ Partial Public Class frmProperties
         Dim ctrlW1 As CtrlWinClass
         ' Addresses are recomputed only while the grid is visible, and only for a single selected
         ' control.
-        If dispMan.IsGridVisible Then
-            For Each ctrlW1 In dispMan.ControlCache(CalibrationTools.GetActiveWindowIndex()).Values
+        If MelriZaCommonModule.IsGridVisible Then
+            For Each ctrlW1 In MelriZaCommonModule.ControlCache(CalibrationTools.GetActiveWindowIndex()).Values
                 If ctrlW1.CtrlAggiornabile And ctrlW1.Selected Then
                     Dim nomedevice As String = ctrlW1.DbMisBasePuro_get
                     If nomedevice <> "" Then
-                        If dispMan.ItemControllers(ctrlW1.windowindex).CountSelected() = 1 Then
+                        If MelriZaCommonModule.ItemControllers(ctrlW1.windowindex).CountSelected() = 1 Then
                             ' The flag is always read from the first device, whatever window the
                             ' control is on.
                             If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(nomedevice).ElfOriented Then
@@ -90,12 +90,12 @@ Partial Public Class frmProperties
                                         ' Both sizes are saved here and written back after the
                                         ' address calculation, so it changes the address but
                                         ' leaves the sizes as they were.
-                                        Dim firstsize1 As Integer = ctrlW1.VarAddressAndSize.VarSource.VariableDesignedSize(dispMan.IsGridVisible)
-                                        Dim firstsize2 As Integer = ctrlW1.VarAddressAndSize.VarSource.CustomSize(dispMan.IsGridVisible)
+                                        Dim firstsize1 As Integer = ctrlW1.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible)
+                                        Dim firstsize2 As Integer = ctrlW1.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)
                                         ctrlW1.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.AppContext.Devices(0).ECTCommObj, _
-                                                                                        nomedevice, dispMan.IsGridVisible, SorgnDevice, 0)
-                                        ctrlW1.VarAddressAndSize.VarSource.VariableDesignedSize(dispMan.IsGridVisible) = firstsize1
-                                        ctrlW1.VarAddressAndSize.VarSource.CustomSize(dispMan.IsGridVisible) = firstsize2
+                                                                                        nomedevice, MelriZaCommonModule.IsGridVisible, SorgnDevice, 0)
+                                        ctrlW1.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible) = firstsize1
+                                        ctrlW1.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = firstsize2
                                     ' For other types the address is not recomputed; only its type
                                     ' is set, ELF here and ETH in the matching branch.
                                     Case Else
@@ -105,12 +105,12 @@ Partial Public Class frmProperties
                                 Select Case ctrlW1.tipo
                                     Case 11, 13
                                         Dim SorgnDevice As String = Me._mainGrid.Rows(3).Cells(Me.selcol).Value
-                                        Dim firstsize1 As Integer = ctrlW1.VarAddressAndSize.VarSource.VariableDesignedSize(dispMan.IsGridVisible)
-                                        Dim firstsize2 As Integer = ctrlW1.VarAddressAndSize.VarSource.CustomSize(dispMan.IsGridVisible)
+                                        Dim firstsize1 As Integer = ctrlW1.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible)
+                                        Dim firstsize2 As Integer = ctrlW1.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)
                                         ctrlW1.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.AppContext.Devices(0).ECTCommObj, _
-                                                                                        nomedevice, dispMan.IsGridVisible, SorgnDevice, 0)
-                                        ctrlW1.VarAddressAndSize.VarSource.VariableDesignedSize(dispMan.IsGridVisible) = firstsize1
-                                        ctrlW1.VarAddressAndSize.VarSource.CustomSize(dispMan.IsGridVisible) = firstsize2
+                                                                                        nomedevice, MelriZaCommonModule.IsGridVisible, SorgnDevice, 0)
+                                        ctrlW1.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible) = firstsize1
+                                        ctrlW1.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = firstsize2
                                     Case Else
                                         ctrlW1.VarAddressAndSize.VarSource.Type = AddressType.ETH
                                 End Select
@@ -124,9 +124,9 @@ Partial Public Class frmProperties
             Next
         End If
         '*****Load or update DynVar addressing 
-        If dispMan.ItemControllers(CalibrationTools.GetActiveWindowIndex()).ResolveKind() <> 0 Then dispMan.ItemControllers(CalibrationTools.GetActiveWindowIndex()).RefreshLayout(False, True)
+        If MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).ResolveKind() <> 0 Then MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).RefreshLayout(False, True)
 
-        dispMan.ItemControllers(CalibrationTools.GetActiveWindowIndex()).RefreshSelection(3, False)
+        MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).RefreshSelection(3, False)
 
         CalibrationTools.UpdateCommandVisibility()
     End Sub
@@ -139,16 +139,16 @@ Partial Public Class frmProperties
     ''' </summary>
     Private Sub PropModific()
         qIvtJsrW8v5l3pMirm7C.FormController.HideForm(True)
-        dispMan.ItemControllers(CalibrationTools.GetActiveWindowIndex()).ClearControls()
-        For Each ctrlW As CtrlWinClass In dispMan.ControlCache(CalibrationTools.GetActiveWindowIndex()).Values
+        MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).ClearControls()
+        For Each ctrlW As CtrlWinClass In MelriZaCommonModule.ControlCache(CalibrationTools.GetActiveWindowIndex()).Values
             If ctrlW.Selected Then
                 Select Case ctrlW.tipo
                     Case 6
-                        dispMan.ItemControllers(CalibrationTools.GetActiveWindowIndex()).AggCtrlPerCtrlSpez(True, ctrlW, -1, False, True, True)
+                        MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).AggCtrlPerCtrlSpez(True, ctrlW, -1, False, True, True)
                 End Select
             End If
         Next
-        dispMan.ItemControllers(CalibrationTools.GetActiveWindowIndex()).RefreshSelection(3, False)
+        MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).RefreshSelection(3, False)
     End Sub
     Private Sub OnTabPageChanged(ByVal b As Object, ByVal e As System.EventArgs) Handles Prop.SelectedIndexChanged
         ' Runs on every tab change, even while the form controller is locked.
@@ -156,7 +156,7 @@ Partial Public Class frmProperties
         If Not qIvtJsrW8v5l3pMirm7C.FormController.IsLocked Then
             ' SelectedIndex is -1 when no tab is selected, so no name is stored then.
             If Prop.SelectedIndex >= 0 Then
-                dispMan.SelectedDisplayName = Prop.TabPages(Prop.SelectedIndex).Name
+                MelriZaCommonModule.SelectedDisplayName = Prop.TabPages(Prop.SelectedIndex).Name
             End If
         End If
     End Sub

@@ -48,8 +48,8 @@ Partial Friend Class DisplayController
             Case 1
                 ' The key is built from the same ID, so the cache entry and its key match.
                 gn = CalibrationTools.NextControlId(Index) : KeyInCollection = CalibrationTools.BuildTimestampedId(Index, gn)
-                Dim cCt As CtrlWinClass = New CtrlWinClass With {.MyKeyInCollection = KeyInCollection, .windowindex = Index, .ID = gn, .OrdineScritturaPerLogStoreEChart = gn, .tipo = tipo, .CustomTitleForeColor = vbpro.FontForeColor, .CustomTitleBackColor = vbpro.FontBackColor, .CustomValueForecolor = vbpro.CellPadding, .CustomValueBackcolor = vbpro.CellSpacing}
-                fnt = New Font(vbpro.FontDefaultNew.Name, vbpro.FontDefaultNew.Size)
+                Dim cCt As CtrlWinClass = New CtrlWinClass With {.MyKeyInCollection = KeyInCollection, .windowindex = Index, .ID = gn, .OrdineScritturaPerLogStoreEChart = gn, .tipo = tipo, .CustomTitleForeColor = MelriZaCommonModule.FontForeColor, .CustomTitleBackColor = MelriZaCommonModule.FontBackColor, .CustomValueForecolor = MelriZaCommonModule.CellPadding, .CustomValueBackcolor = MelriZaCommonModule.CellSpacing}
+                fnt = New Font(MelriZaCommonModule.FontDefaultNew.Name, MelriZaCommonModule.FontDefaultNew.Size)
                 ' The control is marked not updatable until it is fully configured. It becomes
                 ' updatable just before it enters the cache.
                 cCt.Fonte = fnt : cCt.posx = _dragStartX * AppContext.STDgriglayoutwidth : cCt.posy = _dragStartY * AppContext.STDgriglayouthight : cCt.CtrlAggiornabile = False
@@ -59,7 +59,7 @@ Partial Friend Class DisplayController
 
                 ' Text and curve/map elements use sampling -1, while channel-bound elements use 0.
                 cCt.CustomTitle = "TEXT" : cCt.SamplingType = CType(-1, SamplingTypes)
-                cCt.CtrlAggiornabile = True : vbpro.ControlCache(Index).Add(cCt.ID, cCt) : BuildControl(cCt)
+                cCt.CtrlAggiornabile = True : MelriZaCommonModule.ControlCache(Index).Add(cCt.ID, cCt) : BuildControl(cCt)
 
                 Dim acc As Boolean = True : Dim lingr As Integer = -1 : Dim addallgrid As Boolean = False
                 AggiungiAllaGriglia(acc, cCt, lingr, addallgrid, True, True)
@@ -68,66 +68,66 @@ Partial Friend Class DisplayController
                 PushRedoState(cCt) : cCt.Selected = True : UltimoControlloSelezionato(Index)
 
             Case 2, 4, 5
-                vbpro.CurrentConfig.SourceText = CalibrationLoader.StoredText
-                vbpro.CurrentConfig.SourceCount = CalibrationLoader.StoredCount
-                vbpro.CurrentConfig.SearchText = ""
-                vbpro.CurrentConfig.SelectedIndex = 0
+                MelriZaCommonModule.CurrentConfig.SourceText = CalibrationLoader.StoredText
+                MelriZaCommonModule.CurrentConfig.SourceCount = CalibrationLoader.StoredCount
+                MelriZaCommonModule.CurrentConfig.SearchText = ""
+                MelriZaCommonModule.CurrentConfig.SelectedIndex = 0
                 ClientUtilityModule.RememberDevice(CtrlDefaultDescriptor)
-                vbpro.CurrentConfig.ShowDevices = True
-                vbpro.CurrentConfig.ShowCalibrations = False
-                vbpro.CurrentConfig.TableName = "Channels"
-                vbpro.CurrentConfig.WritableOnly = False
-                vbpro.CurrentConfig.MultiDimensional = False
+                MelriZaCommonModule.CurrentConfig.ShowDevices = True
+                MelriZaCommonModule.CurrentConfig.ShowCalibrations = False
+                MelriZaCommonModule.CurrentConfig.TableName = "Channels"
+                MelriZaCommonModule.CurrentConfig.WritableOnly = False
+                MelriZaCommonModule.CurrentConfig.MultiDimensional = False
                 ' Resetting to one empty entry means a cancelled dialog leaves Name empty, so the
                 ' check below exits before anything is created.
-                vbpro.ColumnDefinitions = New vbpro.ColumnDefinition(0) {}
-                vbpro.ColumnDefinitions(0).Reset()
+                MelriZaCommonModule.ColumnDefinitions = New MelriZaCommonModule.ColumnDefinition(0) {}
+                MelriZaCommonModule.ColumnDefinitions(0).Reset()
 
                 ' The flag is saved, forced True for the dialog and restored afterwards.
                 ' RetryCount carries the window index into frmDeviceChannel.
-                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : vbpro.RetryCount = Index : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
+                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : MelriZaCommonModule.RetryCount = Index : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
                 ' On cancel this branch exits and skips the common refresh at the end. If
                 ' setCurrentDtb fails, no control is added but the refresh still runs.
-                If vbpro.CurrentConfig.ChFormChannel <> "" And vbpro.ColumnDefinitions(0).Name <> "" Then
+                If MelriZaCommonModule.CurrentConfig.ChFormChannel <> "" And MelriZaCommonModule.ColumnDefinitions(0).Name <> "" Then
                     Dim fm As String = ""
 
-                    If vbpro.FormStates(Index).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, vbpro.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
-                        CalibrationTools.LoadColorSettings(vbpro.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
+                    If MelriZaCommonModule.FormStates(Index).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
+                        CalibrationTools.LoadColorSettings(MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
                         Dim pre As Boolean = False
-                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.vettoreDevice(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, vbpro.IsGridVisible, pre, True, True, vbpro.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, vbpro.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, vbpro.CurrentConfig.ChFormDevice, fm)
+                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.vettoreDevice(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, MelriZaCommonModule.CurrentConfig.ChFormDevice, fm)
                         gn = 0
                         Dim newid As Integer, KeyInCollectio1 As String
-                        For i As Integer = 0 To UBound(vbpro.ColumnDefinitions)
+                        For i As Integer = 0 To UBound(MelriZaCommonModule.ColumnDefinitions)
                             newid = CalibrationTools.NextControlId(Index) : KeyInCollectio1 = CalibrationTools.BuildTimestampedId(Index, newid)
                             ' AlignToDB is true only when CacheAligBaseTo is 1.
-                            Dim cCt As CtrlWinClass = New CtrlWinClass With {.AlignToDB = (vbpro.CacheAligBaseTo = 1), .MyKeyInCollection = KeyInCollectio1, .windowindex = Index, .ID = newid, .OrdineScritturaPerLogStoreEChart = newid, .tipo = tipo}
+                            Dim cCt As CtrlWinClass = New CtrlWinClass With {.AlignToDB = (MelriZaCommonModule.CacheAligBaseTo = 1), .MyKeyInCollection = KeyInCollectio1, .windowindex = Index, .ID = newid, .OrdineScritturaPerLogStoreEChart = newid, .tipo = tipo}
                             Select Case tipo
                                 Case 4 : cCt.LedOrGaugeOrCustomControlSize = 27
                                 Case 5 : cCt.LedOrGaugeOrCustomControlSize = 300
                             End Select
-                            cCt.CustomTitleForeColor = vbpro.PageWidth : cCt.CustomTitleBackColor = vbpro.PageHeight : cCt.CustomValueForecolor = vbpro.MarginLeft : cCt.CustomValueBackcolor = vbpro.MarginTop
-                            fnt = New Font(vbpro.FontDefaultNew.Name, vbpro.FontDefaultNew.Size) : cCt.Fonte = fnt : cCt.posx = _dragStartX * AppContext.STDgriglayoutwidth : cCt.posy = _dragStartY * AppContext.STDgriglayouthight : cCt.CtrlAggiornabile = False
+                            cCt.CustomTitleForeColor = MelriZaCommonModule.PageWidth : cCt.CustomTitleBackColor = MelriZaCommonModule.PageHeight : cCt.CustomValueForecolor = MelriZaCommonModule.MarginLeft : cCt.CustomValueBackcolor = MelriZaCommonModule.MarginTop
+                            fnt = New Font(MelriZaCommonModule.FontDefaultNew.Name, MelriZaCommonModule.FontDefaultNew.Size) : cCt.Fonte = fnt : cCt.posx = _dragStartX * AppContext.STDgriglayoutwidth : cCt.posy = _dragStartY * AppContext.STDgriglayouthight : cCt.CtrlAggiornabile = False
                             cCt.CustomTitlePosition = 1 : cCt.CustomAuxiliaryTextPosition = 1
                             PushUndoState(cCt)
                             Dim cDevice As String = "", cEntity As String = "", cVariable As String = ""
-                            AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(vbpro.CurrentConfig.ChFormDevice, cDevice, cEntity, cVariable) : cCt.DbMis_set(cDevice, cEntity, cVariable)
+                            AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(MelriZaCommonModule.CurrentConfig.ChFormDevice, cDevice, cEntity, cVariable) : cCt.DbMis_set(cDevice, cEntity, cVariable)
                             ' Alignment carries the channel index. It feeds both DtbChannelIndex
                             ' and StaticTableIndex.
-                            cCt.DtbChannelIndex = vbpro.ColumnDefinitions(i).Alignment : cCt.VarAddressAndSize.VarSource.StaticTableIndex = vbpro.ColumnDefinitions(i).Alignment : cCt.VarAddressAndSize.VarSource.FactoryName = vbpro.ColumnDefinitions(i).Name : cCt.DbMisBasePuro_set(fm)
+                            cCt.DtbChannelIndex = MelriZaCommonModule.ColumnDefinitions(i).Alignment : cCt.VarAddressAndSize.VarSource.StaticTableIndex = MelriZaCommonModule.ColumnDefinitions(i).Alignment : cCt.VarAddressAndSize.VarSource.FactoryName = MelriZaCommonModule.ColumnDefinitions(i).Name : cCt.DbMisBasePuro_set(fm)
                             If fm <> "" Then
                                 ' Address type 3 is used for ELF-oriented devices and type 2
                                 ' otherwise. If fm is empty the type is left unset.
                                 If AppContext.vettoreDevice(0).ECTCommObj.DevIDVAR(fm).ElfOriented Then cCt.VarAddressAndSize.VarSource.Type = CType(3, AddressType) Else cCt.VarAddressAndSize.VarSource.Type = CType(2, AddressType)
                             End If
 
-                            CalibrationTools.ApplyMeasureColors(vbpro.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
-                            CalibrationTools.ApplyValueColors(vbpro.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
+                            CalibrationTools.ApplyMeasureColors(MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
+                            CalibrationTools.ApplyValueColors(MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
                             ' The real address is resolved only after the channel fields above are
                             ' filled in.
-                            LoadChannelFromDatabase(cCt) : AppContext.vettoreDevice(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(vbpro.IsGridVisible, cCt)
+                            LoadChannelFromDatabase(cCt) : AppContext.vettoreDevice(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(MelriZaCommonModule.IsGridVisible, cCt)
                             ' SamplingType is set after LoadControlFromDatabase, so the database
                             ' load cannot change it.
-                            CalibrationTools.LoadControlFromDatabase(cCt, False, loadedFromDb) : cCt.SamplingType = CType(0, SamplingTypes) : cCt.CtrlAggiornabile = True : vbpro.ControlCache(Index).Add(cCt.ID, cCt) : BuildControl(cCt)
+                            CalibrationTools.LoadControlFromDatabase(cCt, False, loadedFromDb) : cCt.SamplingType = CType(0, SamplingTypes) : cCt.CtrlAggiornabile = True : MelriZaCommonModule.ControlCache(Index).Add(cCt.ID, cCt) : BuildControl(cCt)
                             Select Case tipo
                                 Case 5
                                     ' Gauge scaling runs after the control is cached and built.
@@ -161,47 +161,47 @@ Partial Friend Class DisplayController
                 End If
 
             Case 6
-                vbpro.CurrentConfig.SourceText = CalibrationLoader.StoredText
-                vbpro.CurrentConfig.SourceCount = CalibrationLoader.StoredCount
-                vbpro.CurrentConfig.SearchText = ""
-                vbpro.CurrentConfig.SelectedIndex = 0
+                MelriZaCommonModule.CurrentConfig.SourceText = CalibrationLoader.StoredText
+                MelriZaCommonModule.CurrentConfig.SourceCount = CalibrationLoader.StoredCount
+                MelriZaCommonModule.CurrentConfig.SearchText = ""
+                MelriZaCommonModule.CurrentConfig.SelectedIndex = 0
                 ClientUtilityModule.RememberDevice(CtrlDefaultDescriptor)
-                vbpro.CurrentConfig.ShowDevices = True
-                vbpro.CurrentConfig.ShowCalibrations = False
-                vbpro.CurrentConfig.TableName = "Channels"
+                MelriZaCommonModule.CurrentConfig.ShowDevices = True
+                MelriZaCommonModule.CurrentConfig.ShowCalibrations = False
+                MelriZaCommonModule.CurrentConfig.TableName = "Channels"
                 ' Only writable channels are offered for this element.
-                vbpro.CurrentConfig.WritableOnly = True
-                vbpro.CurrentConfig.MultiDimensional = False
-                vbpro.ColumnDefinitions = New vbpro.ColumnDefinition(0) {}
-                vbpro.ColumnDefinitions(0).Reset()
+                MelriZaCommonModule.CurrentConfig.WritableOnly = True
+                MelriZaCommonModule.CurrentConfig.MultiDimensional = False
+                MelriZaCommonModule.ColumnDefinitions = New MelriZaCommonModule.ColumnDefinition(0) {}
+                MelriZaCommonModule.ColumnDefinitions(0).Reset()
 
-                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : vbpro.RetryCount = Index : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
-                If vbpro.CurrentConfig.ChFormDevice <> "" And vbpro.ColumnDefinitions(0).Name <> "" Then
+                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : MelriZaCommonModule.RetryCount = Index : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
+                If MelriZaCommonModule.CurrentConfig.ChFormDevice <> "" And MelriZaCommonModule.ColumnDefinitions(0).Name <> "" Then
                     Dim fm As String = ""
 
-                    If vbpro.FormStates(Index).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, vbpro.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
+                    If MelriZaCommonModule.FormStates(Index).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
                         Dim pre As Boolean = False
-                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.vettoreDevice(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, vbpro.IsGridVisible, pre, True, True, vbpro.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, vbpro.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, vbpro.CurrentConfig.ChFormDevice, fm)
+                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.vettoreDevice(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, MelriZaCommonModule.CurrentConfig.ChFormDevice, fm)
                         gn = 0
                         Dim newid As Integer, KeyInCollectio1 As String
-                        For i As Integer = 0 To UBound(vbpro.ColumnDefinitions)
+                        For i As Integer = 0 To UBound(MelriZaCommonModule.ColumnDefinitions)
                             newid = CalibrationTools.NextControlId(Index) : KeyInCollectio1 = CalibrationTools.BuildTimestampedId(Index, newid)
-                            Dim cCt As CtrlWinClass = New CtrlWinClass With {.AlignToDB = (vbpro.CacheAligBaseTo = 1), .MyKeyInCollection = KeyInCollectio1, .windowindex = Index, .ID = newid, .OrdineScritturaPerLogStoreEChart = newid, .tipo = tipo, .CustomTitleForeColor = vbpro.FontForeColor, .CustomTitleBackColor = vbpro.FontBackColor, .CustomValueForecolor = vbpro.CellPadding, .CustomValueBackcolor = vbpro.CellSpacing}
-                            fnt = New Font(vbpro.FontDefaultNew.Name, vbpro.FontDefaultNew.Size) : cCt.Fonte = fnt : cCt.posx = _dragStartX * AppContext.STDgriglayoutwidth : cCt.posy = _dragStartY * AppContext.STDgriglayouthight : cCt.CtrlAggiornabile = False
+                            Dim cCt As CtrlWinClass = New CtrlWinClass With {.AlignToDB = (MelriZaCommonModule.CacheAligBaseTo = 1), .MyKeyInCollection = KeyInCollectio1, .windowindex = Index, .ID = newid, .OrdineScritturaPerLogStoreEChart = newid, .tipo = tipo, .CustomTitleForeColor = MelriZaCommonModule.FontForeColor, .CustomTitleBackColor = MelriZaCommonModule.FontBackColor, .CustomValueForecolor = MelriZaCommonModule.CellPadding, .CustomValueBackcolor = MelriZaCommonModule.CellSpacing}
+                            fnt = New Font(MelriZaCommonModule.FontDefaultNew.Name, MelriZaCommonModule.FontDefaultNew.Size) : cCt.Fonte = fnt : cCt.posx = _dragStartX * AppContext.STDgriglayoutwidth : cCt.posy = _dragStartY * AppContext.STDgriglayouthight : cCt.CtrlAggiornabile = False
                             cCt.CustomTitlePosition = 0 : cCt.CustomAuxiliaryTextPosition = 0
                             cCt.PotSliderID = 7 : cCt.PotSliderOrientation = 1
                             PushUndoState(cCt)
                             Dim cDevice As String = "", cEntity As String = "", cVariable As String = ""
-                            AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(vbpro.CurrentConfig.ChFormDevice, cDevice, cEntity, cVariable) : cCt.DbMis_set(cDevice, cEntity, cVariable)
-                            cCt.DtbChannelIndex = vbpro.ColumnDefinitions(i).Alignment : cCt.VarAddressAndSize.VarSource.StaticTableIndex = vbpro.ColumnDefinitions(i).Alignment : cCt.VarAddressAndSize.VarSource.FactoryName = vbpro.ColumnDefinitions(i).Name : cCt.DbMisBasePuro_set(fm)
+                            AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(MelriZaCommonModule.CurrentConfig.ChFormDevice, cDevice, cEntity, cVariable) : cCt.DbMis_set(cDevice, cEntity, cVariable)
+                            cCt.DtbChannelIndex = MelriZaCommonModule.ColumnDefinitions(i).Alignment : cCt.VarAddressAndSize.VarSource.StaticTableIndex = MelriZaCommonModule.ColumnDefinitions(i).Alignment : cCt.VarAddressAndSize.VarSource.FactoryName = MelriZaCommonModule.ColumnDefinitions(i).Name : cCt.DbMisBasePuro_set(fm)
                             If fm <> "" Then
                                 If AppContext.vettoreDevice(0).ECTCommObj.DevIDVAR(fm).ElfOriented Then cCt.VarAddressAndSize.VarSource.Type = CType(3, AddressType) Else cCt.VarAddressAndSize.VarSource.Type = CType(2, AddressType)
                             End If
 
-                            CalibrationTools.ApplyMeasureColors(vbpro.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
-                            CalibrationTools.ApplyValueColors(vbpro.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
-                            LoadChannelFromDatabase(cCt) : AppContext.vettoreDevice(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(vbpro.IsGridVisible, cCt)
-                            CalibrationTools.LoadControlFromDatabase(cCt, False, loadedFromDb) : cCt.SamplingType = CType(0, SamplingTypes) : cCt.CtrlAggiornabile = True : vbpro.ControlCache(Index).Add(cCt.ID, cCt) : BuildControl(cCt)
+                            CalibrationTools.ApplyMeasureColors(MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
+                            CalibrationTools.ApplyValueColors(MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
+                            LoadChannelFromDatabase(cCt) : AppContext.vettoreDevice(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(MelriZaCommonModule.IsGridVisible, cCt)
+                            CalibrationTools.LoadControlFromDatabase(cCt, False, loadedFromDb) : cCt.SamplingType = CType(0, SamplingTypes) : cCt.CtrlAggiornabile = True : MelriZaCommonModule.ControlCache(Index).Add(cCt.ID, cCt) : BuildControl(cCt)
                             ' The knob range is computed after the control is cached and built.
                             KnobController.RecalculateKnobRange(Index, cCt)
 
@@ -225,14 +225,14 @@ Partial Friend Class DisplayController
 
             Case 103 To 105
                 ' The per-window device state is reset before the new list is chosen.
-                vbpro.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
+                MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
                 Dim lastTop As Integer = -1
                 _dragStartX = 0
                 _dragStartY = 0
                 ' This places the new lists below the existing control with the greatest Top,
                 ' which is not necessarily the one with the greatest bottom. With an empty cache
                 ' the position stays at 0,0. On equal Top values the first one seen is kept.
-                For Each existingCtrl As CtrlWinClass In vbpro.ControlCache(Index).Values
+                For Each existingCtrl As CtrlWinClass In MelriZaCommonModule.ControlCache(Index).Values
                     Dim existing As New Control
                     TryGetControl(existingCtrl.MyKeyInCollection, found, existing)
                     If found Then
@@ -244,89 +244,89 @@ Partial Friend Class DisplayController
                     End If
                 Next
 
-                vbpro.CurrentConfig.SourceText = CalibrationLoader.StoredText
-                vbpro.CurrentConfig.SourceCount = CalibrationLoader.StoredCount
-                vbpro.CurrentConfig.SearchText = ""
-                vbpro.CurrentConfig.SelectedIndex = 0
+                MelriZaCommonModule.CurrentConfig.SourceText = CalibrationLoader.StoredText
+                MelriZaCommonModule.CurrentConfig.SourceCount = CalibrationLoader.StoredCount
+                MelriZaCommonModule.CurrentConfig.SearchText = ""
+                MelriZaCommonModule.CurrentConfig.SelectedIndex = 0
                 ClientUtilityModule.RememberDevice(CtrlDefaultDescriptor)
-                vbpro.CurrentConfig.ShowDevices = True
+                MelriZaCommonModule.CurrentConfig.ShowDevices = True
                 ' Calibrations are shown in the dialog, preselected from this window's stored
                 ' descriptor and calibration.
-                vbpro.CurrentConfig.ShowCalibrations = True
-                vbpro.CurrentConfig.Descriptor = vbpro.FormStates(Index).Base.Descriptor
+                MelriZaCommonModule.CurrentConfig.ShowCalibrations = True
+                MelriZaCommonModule.CurrentConfig.Descriptor = MelriZaCommonModule.FormStates(Index).Base.Descriptor
                 ' The dialog index is 0-based and the stored one is 1-based, so a stored 3
                 ' preselects index 2. The value is converted back at the write-back below.
-                vbpro.CurrentConfig.CalibrationIndex = vbpro.FormStates(Index).Base.Calibration1BasedIndex - 1
-                vbpro.CurrentConfig.DescriptorCategory = vbpro.FormStates(Index).Base.DescriptorCategory
+                MelriZaCommonModule.CurrentConfig.CalibrationIndex = MelriZaCommonModule.FormStates(Index).Base.Calibration1BasedIndex - 1
+                MelriZaCommonModule.CurrentConfig.DescriptorCategory = MelriZaCommonModule.FormStates(Index).Base.DescriptorCategory
                 Select Case tipo
                     Case 103
-                        vbpro.CurrentConfig.TableName = "CalibrationValues"
-                        vbpro.CurrentConfig.MultiDimensional = False
+                        MelriZaCommonModule.CurrentConfig.TableName = "CalibrationValues"
+                        MelriZaCommonModule.CurrentConfig.MultiDimensional = False
                     Case 104
-                        vbpro.CurrentConfig.TableName = "CalibrationCurves"
-                        vbpro.CurrentConfig.MultiDimensional = True
+                        MelriZaCommonModule.CurrentConfig.TableName = "CalibrationCurves"
+                        MelriZaCommonModule.CurrentConfig.MultiDimensional = True
                     Case 105
-                        vbpro.CurrentConfig.TableName = "CalibrationMaps"
-                        vbpro.CurrentConfig.MultiDimensional = True
+                        MelriZaCommonModule.CurrentConfig.TableName = "CalibrationMaps"
+                        MelriZaCommonModule.CurrentConfig.MultiDimensional = True
                 End Select
-                vbpro.CurrentConfig.WritableOnly = False
-                vbpro.ColumnDefinitions = New vbpro.ColumnDefinition(0) {}
-                vbpro.ColumnDefinitions(0).Reset()
+                MelriZaCommonModule.CurrentConfig.WritableOnly = False
+                MelriZaCommonModule.ColumnDefinitions = New MelriZaCommonModule.ColumnDefinition(0) {}
+                MelriZaCommonModule.ColumnDefinitions(0).Reset()
 
-                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : vbpro.RetryCount = Index : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
+                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : MelriZaCommonModule.RetryCount = Index : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
 
                 ' If no device was picked, nothing is added. Unlike the other branches this does
                 ' not exit, so the common refresh after the Select still runs.
-                If vbpro.CurrentConfig.ChFormDevice <> "" Then
+                If MelriZaCommonModule.CurrentConfig.ChFormDevice <> "" Then
 
                     Dim fm As String = ""
                     Dim pre As Boolean = False
-                    DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.vettoreDevice(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, vbpro.IsGridVisible, pre, True, True, vbpro.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, vbpro.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, vbpro.CurrentConfig.ChFormDevice, fm)
+                    DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.vettoreDevice(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, MelriZaCommonModule.CurrentConfig.ChFormDevice, fm)
                     ' isElf decides both the accept rule below and the address type of each list.
                     Dim isElf As Boolean = AppContext.vettoreDevice(0).ECTCommObj.DevIDVAR(fm).ElfOriented
                     ' ELF-oriented devices must return a channel name. Other devices must return a
                     ' Position of 0 or more.
-                    If vbpro.CurrentConfig.ChFormDevice <> "" And ((vbpro.ColumnDefinitions(0).Name <> "" And isElf) Or (vbpro.ColumnDefinitions(0).Position >= 0 And Not isElf)) Then
-                        If vbpro.FormStates(Index).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, vbpro.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
-                            CalibrationTools.LoadColorSettings(vbpro.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
+                    If MelriZaCommonModule.CurrentConfig.ChFormDevice <> "" And ((MelriZaCommonModule.ColumnDefinitions(0).Name <> "" And isElf) Or (MelriZaCommonModule.ColumnDefinitions(0).Position >= 0 And Not isElf)) Then
+                        If MelriZaCommonModule.FormStates(Index).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
+                            CalibrationTools.LoadColorSettings(MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
                             Dim dtbbase As DataTable
                             Select Case tipo
-                                Case 103 : dtbbase = vbpro.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationValues")
-                                Case 104 : dtbbase = vbpro.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationCurves")
-                                Case 105 : dtbbase = vbpro.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationMaps")
+                                Case 103 : dtbbase = MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationValues")
+                                Case 104 : dtbbase = MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationCurves")
+                                Case 105 : dtbbase = MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationMaps")
                                 Case Else : Exit Sub
                             End Select
                             ' These values are written back to the window base, which is what the
                             ' next call reads at the top of this branch to preselect the same
                             ' device and calibration.
-                            vbpro.FormStates(Index).CalibrationListType = tipo
-                            vbpro.FormStates(Index).Base.DeviceCompleFileName_full = vbpro.CurrentConfig.ChFormDevice
-                            vbpro.FormStates(Index).Base.DeviceShortName_base = vbpro.CurrentConfig.DeviceShortName
-                            If fm <> "" Then vbpro.FormStates(Index).Base.Devicename = AppContext.vettoreDevice(0).ECTCommObj.DevIDVAR(fm).GetDeviceKeyWithOrWithoutMultiDeviceId()
-                            vbpro.FormStates(Index).Base.Descriptor = vbpro.CurrentConfig.Descriptor
-                            vbpro.FormStates(Index).Base.Calibration1BasedIndex = vbpro.CurrentConfig.CalibrationIndex + 1
-                            vbpro.FormStates(Index).Base.DescriptorCategory = vbpro.CurrentConfig.DescriptorCategory
+                            MelriZaCommonModule.FormStates(Index).CalibrationListType = tipo
+                            MelriZaCommonModule.FormStates(Index).Base.DeviceCompleFileName_full = MelriZaCommonModule.CurrentConfig.ChFormDevice
+                            MelriZaCommonModule.FormStates(Index).Base.DeviceShortName_base = MelriZaCommonModule.CurrentConfig.DeviceShortName
+                            If fm <> "" Then MelriZaCommonModule.FormStates(Index).Base.Devicename = AppContext.vettoreDevice(0).ECTCommObj.DevIDVAR(fm).GetDeviceKeyWithOrWithoutMultiDeviceId()
+                            MelriZaCommonModule.FormStates(Index).Base.Descriptor = MelriZaCommonModule.CurrentConfig.Descriptor
+                            MelriZaCommonModule.FormStates(Index).Base.Calibration1BasedIndex = MelriZaCommonModule.CurrentConfig.CalibrationIndex + 1
+                            MelriZaCommonModule.FormStates(Index).Base.DescriptorCategory = MelriZaCommonModule.CurrentConfig.DescriptorCategory
                             gn = 0
                             Dim newid As Integer
-                            For i As Integer = 0 To UBound(vbpro.ColumnDefinitions)
+                            For i As Integer = 0 To UBound(MelriZaCommonModule.ColumnDefinitions)
                                 newid = CalibrationTools.NextControlId(Index) : KeyInCollection = CalibrationTools.BuildTimestampedId(Index, newid)
                                 Dim cCt As CtrlWinClass = New CtrlWinClass
                                 Dim cDevice As String = "", cEntity As String = "", cVariable As String = ""
-                                AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(vbpro.CurrentConfig.ChFormDevice, cDevice, cEntity, cVariable)
+                                AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(MelriZaCommonModule.CurrentConfig.ChFormDevice, cDevice, cEntity, cVariable)
                                 cCt.DbMis_set(cDevice, cEntity, cVariable)
                                 If isElf Then
                                     cCt.VarAddressAndSize.VarSource.Type = CType(3, AddressType)
-                                    cCt.VarAddressAndSize.VarSource.FactoryName = vbpro.ColumnDefinitions(i).Name
-                                    cCt.VarAddressAndSize.VarSource.CalibrationOffset = CLng(vbpro.ColumnDefinitions(i).Position)
+                                    cCt.VarAddressAndSize.VarSource.FactoryName = MelriZaCommonModule.ColumnDefinitions(i).Name
+                                    cCt.VarAddressAndSize.VarSource.CalibrationOffset = CLng(MelriZaCommonModule.ColumnDefinitions(i).Position)
                                 Else
                                     ' Non-ELF entries carry their size in Offset. It is written to
                                     ' both the custom and the designed size for the current grid
                                     ' mode.
                                     cCt.VarAddressAndSize.VarSource.Type = CType(1, AddressType)
-                                    cCt.VarAddressAndSize.VarSource.FactoryName = vbpro.ColumnDefinitions(i).Name
-                                    cCt.VarAddressAndSize.VarSource.CalibrationOffset = CLng(vbpro.ColumnDefinitions(i).Position)
-                                    cCt.VarAddressAndSize.VarSource.CustomSize(vbpro.IsGridVisible) = vbpro.ColumnDefinitions(i).Offset
-                                    cCt.VarAddressAndSize.VarSource.VariableDesignedSize(vbpro.IsGridVisible) = vbpro.ColumnDefinitions(i).Offset
+                                    cCt.VarAddressAndSize.VarSource.FactoryName = MelriZaCommonModule.ColumnDefinitions(i).Name
+                                    cCt.VarAddressAndSize.VarSource.CalibrationOffset = CLng(MelriZaCommonModule.ColumnDefinitions(i).Position)
+                                    cCt.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = MelriZaCommonModule.ColumnDefinitions(i).Offset
+                                    cCt.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible) = MelriZaCommonModule.ColumnDefinitions(i).Offset
                                 End If
                                 cCt.MyKeyInCollection = KeyInCollection
                                 cCt.windowindex = Index
@@ -338,9 +338,9 @@ Partial Friend Class DisplayController
                                 cCt.CtrlAggiornabile = False
                                 ' Here the calibration data is loaded before PushUndoState, so the
                                 ' undo snapshot already holds it.
-                                TryLoadCalibration(AppContext.SendErrorOrReport, cCt, dtbbase, vbpro.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, fm)
+                                TryLoadCalibration(AppContext.SendErrorOrReport, cCt, dtbbase, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, fm)
                                 PushUndoState(cCt)
-                                AppContext.vettoreDevice(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(vbpro.IsGridVisible, cCt)
+                                AppContext.vettoreDevice(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(MelriZaCommonModule.IsGridVisible, cCt)
                                 Select Case tipo
                                     Case 103
                                         cCt.SamplingType = CType(0, SamplingTypes)
@@ -354,7 +354,7 @@ Partial Friend Class DisplayController
                                 ' layout reset.
                                 cCt.CalibrationArray_First_Run = True
                                 cCt.CalibrationArray_Reset_Layout = True
-                                vbpro.ControlCache(Index).Add(cCt.ID, cCt) : BuildControl(cCt)
+                                MelriZaCommonModule.ControlCache(Index).Add(cCt.ID, cCt) : BuildControl(cCt)
                                 Dim acc3 As Boolean = True : Dim lingr As Integer = -1 : Dim addallgrid As Boolean = False
                                 AggiungiAllaGriglia(acc3, cCt, lingr, addallgrid, True, True)
                                 Dim Dimmi As New Control : TryGetControl(cCt.MyKeyInCollection, CorForm2, Dimmi)
@@ -367,9 +367,9 @@ Partial Friend Class DisplayController
                                 If LogService.AggiungiAllaGrigliadefgrid(cCt, False, False) Then AddresBaseCompleteListChanged = True
                                 ' The calibration entry is built and sent only when the window
                                 ' holds exactly one object.
-                                If vbpro.FormStates(Index).QuantitaOggettiFinestra = 1 Then
+                                If MelriZaCommonModule.FormStates(Index).QuantitaOggettiFinestra = 1 Then
                                     CalibrationTools.BuildCalibrationEntry(Index)
-                                    CalibrationNotifier.SendCalibrationDataToMainMenu(vbpro.FormStates(Index).CalibrazionePassaggio, 1000, Nothing)
+                                    CalibrationNotifier.SendCalibrationDataToMainMenu(MelriZaCommonModule.FormStates(Index).CalibrazionePassaggio, 1000, Nothing)
                                 End If
                             Next i
                         End If
@@ -382,25 +382,25 @@ Partial Friend Class DisplayController
                 End If
 
             Case 11, 13
-                vbpro.CurrentConfig.SourceText = CalibrationLoader.StoredText
-                vbpro.CurrentConfig.SourceCount = CalibrationLoader.StoredCount
-                vbpro.CurrentConfig.SearchText = ""
-                vbpro.CurrentConfig.SelectedIndex = 0
+                MelriZaCommonModule.CurrentConfig.SourceText = CalibrationLoader.StoredText
+                MelriZaCommonModule.CurrentConfig.SourceCount = CalibrationLoader.StoredCount
+                MelriZaCommonModule.CurrentConfig.SearchText = ""
+                MelriZaCommonModule.CurrentConfig.SelectedIndex = 0
                 ClientUtilityModule.RememberDevice(CtrlDefaultDescriptor)
                 ' The dialog is opened without the device list for these two kinds.
-                vbpro.CurrentConfig.ShowDevices = False
-                vbpro.CurrentConfig.ShowCalibrations = False
-                vbpro.CurrentConfig.TableName = "Channels"
-                vbpro.CurrentConfig.WritableOnly = False
-                vbpro.CurrentConfig.MultiDimensional = False
-                vbpro.ColumnDefinitions = New vbpro.ColumnDefinition(0) {}
-                vbpro.ColumnDefinitions(0).Reset()
+                MelriZaCommonModule.CurrentConfig.ShowDevices = False
+                MelriZaCommonModule.CurrentConfig.ShowCalibrations = False
+                MelriZaCommonModule.CurrentConfig.TableName = "Channels"
+                MelriZaCommonModule.CurrentConfig.WritableOnly = False
+                MelriZaCommonModule.CurrentConfig.MultiDimensional = False
+                MelriZaCommonModule.ColumnDefinitions = New MelriZaCommonModule.ColumnDefinition(0) {}
+                MelriZaCommonModule.ColumnDefinitions(0).Reset()
 
-                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : vbpro.RetryCount = Index : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
-                If vbpro.CurrentConfig.ChFormDevice <> "" Then
+                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : MelriZaCommonModule.RetryCount = Index : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
+                If MelriZaCommonModule.CurrentConfig.ChFormDevice <> "" Then
                     Dim newid As Integer = CalibrationTools.NextControlId(Index) : KeyInCollection = CalibrationTools.BuildTimestampedId(Index, newid)
-                    Dim cCt As CtrlWinClass = New CtrlWinClass With {.MyKeyInCollection = KeyInCollection, .windowindex = Index, .ID = newid, .OrdineScritturaPerLogStoreEChart = newid, .tipo = tipo, .CustomTitleForeColor = vbpro.FontForeColor, .CustomTitleBackColor = vbpro.FontBackColor, .CustomValueForecolor = vbpro.CellPadding, .CustomValueBackcolor = vbpro.CellSpacing}
-                    Dim fnt1 As Font = New Font(vbpro.FontDefaultNew.Name, vbpro.FontDefaultNew.Size)
+                    Dim cCt As CtrlWinClass = New CtrlWinClass With {.MyKeyInCollection = KeyInCollection, .windowindex = Index, .ID = newid, .OrdineScritturaPerLogStoreEChart = newid, .tipo = tipo, .CustomTitleForeColor = MelriZaCommonModule.FontForeColor, .CustomTitleBackColor = MelriZaCommonModule.FontBackColor, .CustomValueForecolor = MelriZaCommonModule.CellPadding, .CustomValueBackcolor = MelriZaCommonModule.CellSpacing}
+                    Dim fnt1 As Font = New Font(MelriZaCommonModule.FontDefaultNew.Name, MelriZaCommonModule.FontDefaultNew.Size)
                     cCt.Fonte = fnt1
                     cCt.posx = _dragStartX * AppContext.STDgriglayoutwidth
                     cCt.posy = _dragStartY * AppContext.STDgriglayouthight
@@ -419,32 +419,32 @@ Partial Friend Class DisplayController
                     End If
 
                     Dim cDevice As String = "", cEntity As String = "", cVariable As String = ""
-                    AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(vbpro.CurrentConfig.ChFormDevice, cDevice, cEntity, cVariable)
+                    AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(MelriZaCommonModule.CurrentConfig.ChFormDevice, cDevice, cEntity, cVariable)
                     cCt.DbMis_set(cDevice, cEntity, cVariable)
                     Dim fm As String = ""
 
                     ' The database is selected from the value built by DbMis_set. If it fails, no
                     ' undo state is pushed and no control is added.
-                    If vbpro.FormStates(Index).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, cCt.DbMisCompleto_get(), AppContext.DeviceCatalog) = True Then
+                    If MelriZaCommonModule.FormStates(Index).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, cCt.DbMisCompleto_get(), AppContext.DeviceCatalog) = True Then
                         ' Undo is pushed only once the database is selected.
                         PushUndoState(cCt)
                         Dim pre As Boolean = False
-                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.vettoreDevice(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, vbpro.IsGridVisible, pre, True, True, vbpro.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, vbpro.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, cCt.DbMisCompleto_get(), fm)
+                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.vettoreDevice(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, cCt.DbMisCompleto_get(), fm)
                         cCt.DbMisBasePuro_set(fm)
-                        CalibrationTools.ApplyMeasureColors(vbpro.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
-                        CalibrationTools.ApplyValueColors(vbpro.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
+                        CalibrationTools.ApplyMeasureColors(MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
+                        CalibrationTools.ApplyValueColors(MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
                         cCt.CustomTitle = "0x0"
                         cCt.VarAddressAndSize.VarSource.Type = CType(1, AddressType)
                         ' The address is computed with the type-1 setting made just above.
-                        cCt.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.vettoreDevice(0).ECTCommObj, fm, vbpro.IsGridVisible, cCt.VarAddressAndSize.VarSource.Type, cCt.VarAddressAndSize.VarSource.StaticTableIndex, "", 0UL, 0)
+                        cCt.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.vettoreDevice(0).ECTCommObj, fm, MelriZaCommonModule.IsGridVisible, cCt.VarAddressAndSize.VarSource.Type, cCt.VarAddressAndSize.VarSource.StaticTableIndex, "", 0UL, 0)
 
                         cCt.CustomScaling = New ScaleConverter
                         If tipo = 13 Then
-                            cCt.VarAddressAndSize.VarSource.CustomSize(vbpro.IsGridVisible) = 1
+                            cCt.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = 1
                             cCt.EsponenteBase2NByteMemDumpRiga = 4
                         End If
                         cCt.SamplingType = CType(0, SamplingTypes)
-                        cCt.CtrlAggiornabile = True : vbpro.ControlCache(Index).Add(cCt.ID, cCt) : BuildControl(cCt)
+                        cCt.CtrlAggiornabile = True : MelriZaCommonModule.ControlCache(Index).Add(cCt.ID, cCt) : BuildControl(cCt)
                         Dim acc1 As Boolean = True : Dim lingr As Integer = -1 : Dim addallgrid As Boolean = False
                         AggiungiAllaGriglia(acc1, cCt, lingr, addallgrid, True, True)
                         PushRedoState(cCt) : cCt.Selected = True : UltimoControlloSelezionato(Index)
@@ -476,7 +476,7 @@ Partial Friend Class DisplayController
         ' Log columns are rebuilt only when a control was added to the log grid and logging is on
         ' for this window.
         If AddresBaseCompleteListChanged Then
-            If vbpro.FormStates(Index).LogEnable Then LogService.RebuildLogColumns(vbpro.ItemControllers(Index).IsFlagged)
+            If MelriZaCommonModule.FormStates(Index).LogEnable Then LogService.RebuildLogColumns(MelriZaCommonModule.ItemControllers(Index).IsFlagged)
         End If
         UpdateOutsideControls(True, False)
         UpdateStackedControls(True)

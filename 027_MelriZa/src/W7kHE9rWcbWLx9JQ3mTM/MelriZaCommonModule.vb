@@ -423,5 +423,12 @@ Partial Friend Module MelriZaCommonModule
 
     Public ReadRanges(1000) As ReadRangeEntry
 
+    ''' <summary>New controls of the editor: aligned to the device base (1), their font and title colours.</summary>
+    Public CacheAligBaseTo As Integer
+    Public FontDefaultNew As Font = SystemFonts.DefaultFont
+    Public BaseFont As Font = SystemFonts.DefaultFont
+    Public FontForeColor As Integer
+    Public FontBackColor As Integer
+
 End Module
 End Namespace

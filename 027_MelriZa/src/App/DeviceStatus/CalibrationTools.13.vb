@@ -20,9 +20,9 @@ Partial Friend Module CalibrationTools
 
         'costruisco una lista appoggio (non ho le dropdownlist dei canali, solo qaulli dei controlli
         Dim llista_nomi_ch_presi_dai_controlli As New Dictionary(Of String, String)
-        For Each qCanale In MainImageDict.ControlCache.Values
+        For Each qCanale In MelriZaCommonModule.ControlCache.Values
             For Each qContr In qCanale.Values
-                If MainImageDict.FormStates(qContr.windowindex).Loaded = True Then
+                If MelriZaCommonModule.FormStates(qContr.windowindex).Loaded = True Then
                     If qContr.CtrlAggiornabile = True Then
                         ' Controls with tipo 1 take no part in the check.
                         If qContr.tipo = 1 Then
@@ -145,7 +145,7 @@ Partial Friend Module CalibrationTools
         varlinkagloable = 0
         ' The address is computed from sQTABADR before the "*" is stripped, so the marker reaches
         ' CalcolaIndirizzoASize. The row lookups below use the stripped name.
-        CtrlWinTmp.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.AppContext.Devices(0).ECTCommObj, sQDbPure, MainImageDict.IsGridVisible, sQTABADR, 0)
+        CtrlWinTmp.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.AppContext.Devices(0).ECTCommObj, sQDbPure, MelriZaCommonModule.IsGridVisible, sQTABADR, 0)
         Dim Varok As Boolean
         Varok = False
         Dim isarray As Boolean = False
@@ -158,7 +158,7 @@ Partial Friend Module CalibrationTools
         sQTABADR = Replace(sQTABADR, "*", "")
 
         ' On a bad address, and likewise on a failed read below, all three outputs become "#".
-        If CtrlWinTmp.VarAddressAndSize.AddressIsOk(MainImageDict.IsGridVisible) = False Then
+        If CtrlWinTmp.VarAddressAndSize.AddressIsOk(MelriZaCommonModule.IsGridVisible) = False Then
 
             sQaddress = "#"
             brettificato = "#"
@@ -172,8 +172,8 @@ Partial Friend Module CalibrationTools
         ReDim tmparray(-1)
         ' A negative return counts as a failed read. tmparray starts empty and is filled by this
         ' call.
-        If (AppContext.AppContext.Devices(0).ECTCommObj.SCO_ReadCAN_versioni(MainImageDict.IsGridVisible, sQDbPure,
-                                                               CtrlWinTmp.VarAddressAndSize.VarSource.FullAddressProperty(MainImageDict.IsGridVisible).ReadOnlyAddressValue(), CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), tmparray, tmpBuffer) < 0) Then
+        If (AppContext.AppContext.Devices(0).ECTCommObj.SCO_ReadCAN_versioni(MelriZaCommonModule.IsGridVisible, sQDbPure,
+                                                               CtrlWinTmp.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), tmparray, tmpBuffer) < 0) Then
 
             sQaddress = "#"
             brettificato = "#"
@@ -249,45 +249,45 @@ Partial Friend Module CalibrationTools
 
         If is_the_original_string_switching_to_float = True Then
             Dim hexstring As String
-            hexstring = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), False, tmparray)
+            hexstring = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), False, tmparray)
             ' btipo is always decoded from the hex in buffer order, whatever the case below picks
             ' for the other two outputs.
-            btipo = CalneZa.StringModule.STRING_FROM_HEX(hexstring, CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible))
+            btipo = CalneZa.StringModule.STRING_FROM_HEX(hexstring, CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible))
 
             ' The cases compare scaledtype multiplied back by 256, so 1280, 512, 768 and 1024
             ' stand for scaledtype 5, 2, 3 and 4. Only case 5 and Case Else apply the device
             ' LSBMSB order. Cases 2, 3 and 4 keep the buffer order.
             Select Case scaledtype * 256
                 Case 1280
-                    sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, tmparray)
+                    sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, tmparray)
                     sQaddress = "0x" & sQaddress
                     brettificato = sQaddress
                 Case 512
-                    sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), False, tmparray)
+                    sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), False, tmparray)
                     sQaddress = "0x" & sQaddress
                     brettificato = sQaddress
                 Case 768
-                    sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), False, tmparray)
+                    sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), False, tmparray)
                     sQaddress = "0x" & sQaddress
                     brettificato = CalneZa.StringModule.BIN_FROM_HEX(sQaddress)
                 Case 1024
-                    sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), False, tmparray)
-                    brettificato = CalneZa.StringModule.STRING_FROM_HEX(sQaddress, CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible))
+                    sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), False, tmparray)
+                    brettificato = CalneZa.StringModule.STRING_FROM_HEX(sQaddress, CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible))
                     sQaddress = "0x" & sQaddress
                 Case Else
 
                     ' ELFVarType 3 reads the buffer as a floating value and scales it with
                     ' ScaleConv. Every other ELFVarType goes through the integer path below.
                     If adow = 3 Then
-                        sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, tmparray)
+                        sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, tmparray)
                         Dim vtemp As Double
                         Dim RealZ As Boolean
-                        vtemp = CalneZa.MathModule.GeneralReadFloatDataFromBuffer(tmparray, CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, RealZ)
+                        vtemp = CalneZa.MathModule.GeneralReadFloatDataFromBuffer(tmparray, CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, RealZ)
                         vtemp = ScaleConv.IngOrigToScaledIng_X_Double(vtemp)
                         brettificato = CalneZa.StringModule.NUM_to_STRINGA_formato(vtemp, output_format)
                         sQaddress = "0x" & sQaddress
                     Else
-                        sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, tmparray)
+                        sQaddress = CalneZa.StringModule.FromOneBasedByteArrayToHexString(CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(sQDbPure).LSBMSB, tmparray)
                         Dim vtemp2 As Double
                         Dim varulongdown As ULong
                         Try
@@ -300,7 +300,7 @@ Partial Friend Module CalibrationTools
                         End Try
 
                         ' The last argument is True only for scaledtype 1.
-                        vtemp2 = ScaleConv.Bintoing_X(varulongdown, CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MainImageDict.IsGridVisible), (scaledtype = 1))
+                        vtemp2 = ScaleConv.Bintoing_X(varulongdown, CtrlWinTmp.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), (scaledtype = 1))
                         brettificato = CalneZa.StringModule.NUM_to_STRINGA_formato(vtemp2, output_format)
                         sQaddress = "0x" & sQaddress
                     End If
@@ -320,7 +320,7 @@ Partial Friend Module CalibrationTools
     Public Sub ResetCalibrationStateIfInactive()
         Dim isvalidpresent As Boolean
         isvalidpresent = False
-        For Each qCanale In MainImageDict.ControlCache.Values
+        For Each qCanale In MelriZaCommonModule.ControlCache.Values
             For Each qContr In qCanale.Values
                 If qContr.AbilitatoAllaComunicazione = True Then
                     If qContr.CtrlAggiornabile = True Then
@@ -335,8 +335,8 @@ Partial Friend Module CalibrationTools
         If isvalidpresent = False Then
             Calibration.CalibrationLoader.StoredText = ""
             Calibration.CalibrationLoader.StoredCount = 0
-            MainImageDict.CurrentConfig.CalibrationName = ""
-            MainImageDict.CurrentConfig.CalibrationCount = 0
+            MelriZaCommonModule.CurrentConfig.CalibrationName = ""
+            MelriZaCommonModule.CurrentConfig.CalibrationCount = 0
 
         End If
 
@@ -391,7 +391,7 @@ Partial Friend Module CalibrationTools
     Public Sub UpdateCalibrationPassage(ByVal CalibrazioneInDownload As Boolean, ByVal CtrlWinTmp As TalvaLor.CtrlWinClass, ByVal windowindex As Short)
 
         Dim inrescache As Boolean
-        Dim TipologiaCalibrazione As Controllo_tipo_potenziometro = MainImageDict.ItemControllers(CtrlWinTmp.windowindex).GetPotentiometerControl(CtrlWinTmp.MyKeyInCollection, inrescache)
+        Dim TipologiaCalibrazione As Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(CtrlWinTmp.windowindex).GetPotentiometerControl(CtrlWinTmp.MyKeyInCollection, inrescache)
         Dim PassedPassaggioDatiEditazioneCalibrazione As CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione
         PassedPassaggioDatiEditazioneCalibrazione = Nothing
 
