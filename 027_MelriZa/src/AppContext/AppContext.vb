@@ -15,5 +15,13 @@ Module AppContext
     Public DeviceCatalog As New EvmeLor()
     Public AlterDeviceMode As EvmeLor.AlterDeviceEnum
     Public Devices() As ECTServerNode
+
+    ''' <summary>The menu texts and messages (lang\MelriZa.SDBX).</summary>
+    Public LanguageData As New DataSet
+
+    ''' <summary>The text ID of table form in the language chosen (MelriZaCommonModule.OperatorName); the ID itself when missing.</summary>
+    Public Function LoadPhrase(ByVal form As String, ByVal ID As String, ByVal arg() As String) As String
+        Return CalneZa.EvneZa.GetMenuItem(LanguageData, form, MelriZaCommonModule.OperatorName, ID, ID, arg)
+    End Function
 End Module
 End Namespace

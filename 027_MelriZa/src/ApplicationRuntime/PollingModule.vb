@@ -2022,7 +2022,7 @@ Namespace ApplicationRuntime
                 If Not descriptors.Contains(descriptor.ToUpper()) Then
                     Dim joined As String = Join(descriptors.ToArray(), ",")
                     Dim messageArgs() As String = {joined, descriptor}
-                    ClientUtilityModule.ShowToast(AppContext.AppContext.GetMessageText("MsgBox", "MSG159", messageArgs))
+                    ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG159", messageArgs))
                 End If
             End If
         End Sub

@@ -49,7 +49,7 @@ Public Class Controllo_SliderDouble
         If MyMaxSD > contro.DtbLimMaximumIng Then
             MyMaxSD = contro.DtbLimMaximumIng
         End If
-        MyNumRegisters = SystemMod.MainMDI(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(contro, SystemMod.MainMDI(0).ECTCommObj.DevIDVAR.Item(contro.DbMisBasePuro_get).ElfOriented)
+        MyNumRegisters = AppContext.AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(contro, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(contro.DbMisBasePuro_get).ElfOriented)
 
         ' Both limits at zero means no range was given, so the bounds come from the register width
         ' instead. For example, 2 registers give 256^2 = 65536, so signed uses 32768 and 32767.
@@ -70,12 +70,12 @@ Public Class Controllo_SliderDouble
                 SuperDebugPrint(ex.Message)
             End Try
 
-            MyMinSD = SystemMod.MainMDI(0).ECTCommObj.Bintoing_X(minBIN, contro)
-            MyMaxSD = SystemMod.MainMDI(0).ECTCommObj.Bintoing_X(MaxBIN, contro)
+            MyMinSD = AppContext.AppContext.Devices(0).ECTCommObj.Bintoing_X(minBIN, contro)
+            MyMaxSD = AppContext.AppContext.Devices(0).ECTCommObj.Bintoing_X(MaxBIN, contro)
         End If
-        MyOldTempValIngegneristico = SystemMod.MainMDI(0).ECTCommObj.Ingtobin_X(MyMinSD, contro, SystemMod.MainMDI(0).ECTCommObj.DevIDVAR.Item(contro.DbMisBasePuro_get).ElfOriented)
+        MyOldTempValIngegneristico = AppContext.AppContext.Devices(0).ECTCommObj.Ingtobin_X(MyMinSD, contro, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(contro.DbMisBasePuro_get).ElfOriented)
         MyTempValIngegneristico = Segnato(MyOldTempValIngegneristico, MyNumRegisters, IsSigned(contro.CustomConversionANDType))
-        MyOldTempValLongdoubleBin = SystemMod.MainMDI(0).ECTCommObj.Ingtobin_X(MyMaxSD, contro, SystemMod.MainMDI(0).ECTCommObj.DevIDVAR.Item(contro.DbMisBasePuro_get).ElfOriented)
+        MyOldTempValLongdoubleBin = AppContext.AppContext.Devices(0).ECTCommObj.Ingtobin_X(MyMaxSD, contro, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(contro.DbMisBasePuro_get).ElfOriented)
         MyTempValLongdoubleBin = Segnato(MyOldTempValLongdoubleBin, MyNumRegisters, IsSigned(contro.CustomConversionANDType))
         ' These bounds match the designer's Minimum and Maximum, the limits of the slider's
         ' Integer values.
@@ -111,8 +111,8 @@ Public Class Controllo_SliderDouble
         Dim MyTempValNew As Double
 
         MyRealValueSD = in_value
-        MyOldTempValBin = SystemMod.MainMDI(0).ECTCommObj.Ingtobin_X(MyRealValueSD, contro, SystemMod.MainMDI(0).ECTCommObj.DevIDVAR.Item(contro.DbMisBasePuro_get).ElfOriented)
-        MyTempValNew = Segnato(MyOldTempValBin, SystemMod.MainMDI(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(contro, SystemMod.MainMDI(0).ECTCommObj.DevIDVAR.Item(contro.DbMisBasePuro_get).ElfOriented), IsSigned(contro.CustomConversionANDType))
+        MyOldTempValBin = AppContext.AppContext.Devices(0).ECTCommObj.Ingtobin_X(MyRealValueSD, contro, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(contro.DbMisBasePuro_get).ElfOriented)
+        MyTempValNew = Segnato(MyOldTempValBin, AppContext.AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(contro, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(contro.DbMisBasePuro_get).ElfOriented), IsSigned(contro.CustomConversionANDType))
         ' The jump guard is off while the value is set from code, so large programmatic moves are
         ' never cancelled.
         SliderPNEpermetted = False
@@ -129,8 +129,8 @@ Public Class Controllo_SliderDouble
     ''' </summary>
     Public Function GetSlidingFreedomValueDouble(ByVal contro As TalvaLor.CtrlWinClass) As Double
         Dim SliderValue As Double = MySlider.Value
-        Dim BinValue As Ulong = SystemMod.MainMDI(0).ECTCommObj.ForcePositive(SliderValue, contro)
-        GetSlidingFreedomValueDouble = SystemMod.MainMDI(0).ECTCommObj.Bintoing_X(BinValue, contro)
+        Dim BinValue As Ulong = AppContext.AppContext.Devices(0).ECTCommObj.ForcePositive(SliderValue, contro)
+        GetSlidingFreedomValueDouble = AppContext.AppContext.Devices(0).ECTCommObj.Bintoing_X(BinValue, contro)
     End Function
     ''' <summary>
     ''' Returns the raw slider position, not engineering units.

@@ -141,7 +141,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         Buffer_aggiorna_output_mchannel = AppContext.AppContext.AggiornaOutputMChannel
         AppContext.AppContext.AggiornaOutputMChannel = False
         ApplicationRuntime.PollingModule.WaitForPendingWorker()
-        HasFocusOnGrid = CALIBRATIONARRAY_CARICA_TABELLA(AppAccessors.AppGateway.Forms.frmMDI)
+        HasFocusOnGrid = CALIBRATIONARRAY_CARICA_TABELLA(My.Forms.frmMDI)
         AppContext.AppContext.AggiornaOutputMChannel = Buffer_aggiorna_output_mchannel
         Ricaricami = HasFocusOnGrid
 
@@ -422,15 +422,15 @@ Partial Public Class Controllo_tipo_CalibrationArray
         MelriZaCommonModule.AllowEdit = False
         If MelriZaCommonModule.IsDefaultLayout Then MelriZaCommonModule.IsDefaultLayout = False
 
-        Carico_lingua_form(AppContext.AppContext.LanguageId, MelriZaCommonModule.OperatorName, Me, Me.Name, False)
+        Carico_lingua_form(AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, Me, Me.Name, False)
 
 
-        AbsCheckBox.Text = AppContext.AppContext.GetLocalizedString("CalibrationArrayControl", "EDITOPTIONS_ALGCHECKBOX", Nothing)
-        PercCheckBox.Text = AppContext.AppContext.GetLocalizedString("CalibrationArrayControl", "EDITOPTIONS_PERCENTCHECKBOX", Nothing)
-        AbsIncLayoutControlItem.Text = AppContext.AppContext.GetLocalizedString("CalibrationArrayControl", "EDITOPTIONS_ALGSMALL", Nothing)
-        AbsShiftIncLayoutControlItem.Text = AppContext.AppContext.GetLocalizedString("CalibrationArrayControl", "EDITOPTIONS_ALGLARGE", Nothing)
-        PercIncLayoutControlItem.Text = AppContext.AppContext.GetLocalizedString("CalibrationArrayControl", "EDITOPTIONS_PERCENTSMALL", Nothing)
-        PercShiftIncLayoutControlItem.Text = AppContext.AppContext.GetLocalizedString("CalibrationArrayControl", "EDITOPTIONS_PERCENTLARGE", Nothing)
+        AbsCheckBox.Text = AppContext.AppContext.LoadPhrase("CalibrationArrayControl", "EDITOPTIONS_ALGCHECKBOX", Nothing)
+        PercCheckBox.Text = AppContext.AppContext.LoadPhrase("CalibrationArrayControl", "EDITOPTIONS_PERCENTCHECKBOX", Nothing)
+        AbsIncLayoutControlItem.Text = AppContext.AppContext.LoadPhrase("CalibrationArrayControl", "EDITOPTIONS_ALGSMALL", Nothing)
+        AbsShiftIncLayoutControlItem.Text = AppContext.AppContext.LoadPhrase("CalibrationArrayControl", "EDITOPTIONS_ALGLARGE", Nothing)
+        PercIncLayoutControlItem.Text = AppContext.AppContext.LoadPhrase("CalibrationArrayControl", "EDITOPTIONS_PERCENTSMALL", Nothing)
+        PercShiftIncLayoutControlItem.Text = AppContext.AppContext.LoadPhrase("CalibrationArrayControl", "EDITOPTIONS_PERCENTLARGE", Nothing)
         ' BuildToolbarImages creates a new ImageList, so it must run before the toolstrip is given
         ' that list and before the buttons are built.
         BuildToolbarImages()
@@ -555,11 +555,11 @@ Partial Public Class Controllo_tipo_CalibrationArray
         currecoId = 11
         AddToolbarButton("CalibrationArrayControl", currecoId, index, "")
         currecoId = 12
-        AddToolbarButton("CalibrationArrayControl", currecoId, index, AppContext.AppContext.GetLocalizedString("CalibrationArrayControl", "BUTTON12_TOOLTIP", Nothing))
+        AddToolbarButton("CalibrationArrayControl", currecoId, index, AppContext.AppContext.LoadPhrase("CalibrationArrayControl", "BUTTON12_TOOLTIP", Nothing))
         currecoId = 13
-        AddToolbarButton("CalibrationArrayControl", currecoId, index, AppContext.AppContext.GetLocalizedString("CalibrationArrayControl", "BUTTON13_TOOLTIP", Nothing))
+        AddToolbarButton("CalibrationArrayControl", currecoId, index, AppContext.AppContext.LoadPhrase("CalibrationArrayControl", "BUTTON13_TOOLTIP", Nothing))
         currecoId = 14
-        AddToolbarButton("CalibrationArrayControl", currecoId, index, AppContext.AppContext.GetLocalizedString("CalibrationArrayControl", "BUTTON14_TOOLTIP", Nothing))
+        AddToolbarButton("CalibrationArrayControl", currecoId, index, AppContext.AppContext.LoadPhrase("CalibrationArrayControl", "BUTTON14_TOOLTIP", Nothing))
 
         'separatore
         currecoId = 20
@@ -618,11 +618,11 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
         Dim SuperTooltip1 As New SuperTooltipInfo
         SuperTooltip1.Color = eTooltipColor.System
-        SuperTooltip1.BodyText = AppContext.AppContext.GetLocalizedString("ToolTip", "ALIGN_VERTICALLY_3D_CHART", Nothing)
+        SuperTooltip1.BodyText = AppContext.AppContext.LoadPhrase("ToolTip", "ALIGN_VERTICALLY_3D_CHART", Nothing)
         Me.GetSuperTooltip().SetSuperTooltip(Me.ButtonALV, SuperTooltip1)
         Dim SuperTooltip2 As New SuperTooltipInfo
         SuperTooltip2.Color = eTooltipColor.System
-        SuperTooltip2.BodyText = AppContext.AppContext.GetLocalizedString("ToolTip", "ALIGN_HORIZONTALLY_3D_CHART", Nothing)
+        SuperTooltip2.BodyText = AppContext.AppContext.LoadPhrase("ToolTip", "ALIGN_HORIZONTALLY_3D_CHART", Nothing)
         Me.GetSuperTooltip().SetSuperTooltip(Me.ButtonALH, SuperTooltip2)
 
     End Sub

@@ -56,7 +56,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         Dim key_code As String = "BUTTON" & Strings.Right("0" & LTrim(Str(index)), NumberOfDig)
         Dim newkey = key_code
         Dim used_default As Boolean
-        Dim LocalString As String = EvneZa.GetMenuItem(AppContext.AppContext.LoadedXMLDialogFile, key, MelriZaCommonModule.OperatorName, key_code, "", Nothing, used_default)
+        Dim LocalString As String = EvneZa.GetMenuItem(AppContext.AppContext.LanguageData, key, MelriZaCommonModule.OperatorName, key_code, "", Nothing, used_default)
         ' The key code itself is the label unless GetMenuItem sets used_default.
         If used_default Then newkey = LocalString
         item = ToolStripVettore.Items.Add("")
@@ -89,7 +89,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         Dim key_code As String = "BUTTON" & Strings.Right("0" & Trim(Str(index)), 2)
         Dim newkey = key_code
         Dim used_default As Boolean
-        Dim LocalString As String = EvneZa.GetMenuItem(AppContext.AppContext.LoadedXMLDialogFile, key, MelriZaCommonModule.OperatorName, key_code, "", Nothing, used_default)
+        Dim LocalString As String = EvneZa.GetMenuItem(AppContext.AppContext.LanguageData, key, MelriZaCommonModule.OperatorName, key_code, "", Nothing, used_default)
 
         If used_default Then newkey = LocalString
         MenuStrip2d.Items.Add(newkey)
@@ -217,7 +217,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 AppContext.AppContext.DeviceCatalog, _
                 Me, _
                 mObjectDescriptor, _
-                AppContext.AppContext.LoadedXMLDialogFile, _
+                AppContext.AppContext.LanguageData, _
                 AppContext.AppContext.UserControlDialogKey, _
                 MelriZaCommonModule.OperatorName, _
                 MelriZaCommonModule.ThresholdLevel, _

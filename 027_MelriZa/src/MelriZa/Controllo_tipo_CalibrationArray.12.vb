@@ -452,7 +452,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         Dim temp_shift_som As Byte
         Dim CurToolbarClick As Long
         Dim CurToolbarClickTime As Integer
-        CurToolbarClick = AppAccessors.AppGateway.Computer.Clock.TickCount
+        CurToolbarClick = My.Computer.Clock.TickCount
         CurToolbarClickTime = 500
         ' ScaleFactor holds the tick count of the last key that reached the end of this handler.
         ' These five keys are swallowed if they come within 200 ms of it. Exiting here or at the
@@ -607,11 +607,11 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 End If
             Case Keys.C
                 ' Plain C and V do nothing; copy and paste need Ctrl and a visible grid.
-                If AppAccessors.AppGateway.Computer.Keyboard.CtrlKeyDown Then
+                If My.Computer.Keyboard.CtrlKeyDown Then
                     If IsGridVisible() Then CopyGridToClipboard()
                 End If
             Case Keys.V
-                If AppAccessors.AppGateway.Computer.Keyboard.CtrlKeyDown Then
+                If My.Computer.Keyboard.CtrlKeyDown Then
                     If IsGridVisible() Then
                         ' The paste and the vector refresh sit between the before-edit and
                         ' after-edit hooks.
@@ -623,7 +623,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 End If
         End Select
         ' Only key presses that reach this point store a tick; see the 200 ms check above.
-        ScaleFactor = AppAccessors.AppGateway.Computer.Clock.TickCount
+        ScaleFactor = My.Computer.Clock.TickCount
     End Sub
 
 End Class

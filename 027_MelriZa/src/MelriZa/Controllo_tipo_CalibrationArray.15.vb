@@ -77,7 +77,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             If (Not AppContext.AppContext.GridFilterService.Vettore_immutato()) Then
                 ' The device write happens only when the service reports a changed vector. The
                 ' flag set next is what later allows the send to the main menu.
-                SCRIVI_IN_CENTRALINA_PARTI_ARRAY_MODIFICATE(AppAccessors.AppGateway.Forms.frmMDI)
+                SCRIVI_IN_CENTRALINA_PARTI_ARRAY_MODIFICATE(My.Forms.frmMDI)
                 'segno d'aver effettuato operazioni sulle parti in gestore array
                 OperazioniSuSpecificheParti = True
             End If

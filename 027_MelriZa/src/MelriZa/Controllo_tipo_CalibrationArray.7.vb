@@ -465,7 +465,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
 
             .Labels(0).Visible = True
-            .Labels(0).Text = AppContext.AppContext.GetStringaLinguaDispositivo("CalibrationArrayControl", "EDITPOINT", Nothing) + " " + name_x + " = " + _
+            .Labels(0).Text = AppContext.AppContext.LoadPhrase("CalibrationArrayControl", "EDITPOINT", Nothing) + " " + name_x + " = " + _
                     NUM_to_STRINGA_decimali_significativi(new_value_x, 3, ".") + " ; " + name_z + " = " + NUM_to_STRINGA_decimali_significativi(new_value_z, 3, ".") + " ; " + _
                                 name_y + " = " + NUM_to_STRINGA_decimali_significativi(new_value_y, 3, ".")
 
@@ -484,7 +484,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
 
                 .Labels(1).Visible = True
-                .Labels(1).Text = AppContext.AppContext.GetStringaLinguaDispositivo("CalibrationArrayControl", "WORKINGPOINT", Nothing) + " " + name_x + " = " + _
+                .Labels(1).Text = AppContext.AppContext.LoadPhrase("CalibrationArrayControl", "WORKINGPOINT", Nothing) + " " + name_x + " = " + _
                         NUM_to_STRINGA_decimali_significativi(ChartVar_animated_C_Val, 3, ".") + " ; " + name_z + " = " + _
                         NUM_to_STRINGA_decimali_significativi(ChartVar_animated_R_Val, 3, ".") + " ; " + _
                                     name_y + " = " + NUM_to_STRINGA_decimali_significativi(new_value_y, 3, ".")

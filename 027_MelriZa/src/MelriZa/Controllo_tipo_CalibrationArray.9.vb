@@ -794,7 +794,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
             ' Label 0 text is rebuilt on every call, including a refresh, so it always shows the
             ' current cursor X.
-            StripGrafico.Labels.Item(0).Text = Global.AppContext.AppContext.LEGGI_FRASE("CalibrationArrayControl", "EDITPOINT", Nothing) & " " & FormStates(_currentIndex).StripVXName.Trim() & " = " & NUM_to_STRINGA_decimali_significativi(FormStates(_currentIndex).CURSOREX, 3, ".")
+            StripGrafico.Labels.Item(0).Text = Global.AppContext.AppContext.LoadPhrase("CalibrationArrayControl", "EDITPOINT", Nothing) & " " & FormStates(_currentIndex).StripVXName.Trim() & " = " & NUM_to_STRINGA_decimali_significativi(FormStates(_currentIndex).CURSOREX, 3, ".")
 
 
             'refresh grahics

@@ -431,8 +431,8 @@ Namespace MelriZa
                 ' The list is rebuilt each time the grid asks for it, so it always reflects the
                 ' current results of both lookups.
                 Dim lst As List(Of String) = New List(Of String) From {
-                    Global.AppContext.AppContext.GML("frmSetCom", "ExternalKnobCommunicationType_RS232_OPTION", Nothing),
-                    Global.AppContext.AppContext.GML("frmSetCom", "ExternalKnobCommunicationType_TCPIP_OPTION", Nothing)
+                    Global.AppContext.AppContext.LoadPhrase("frmSetCom", "ExternalKnobCommunicationType_RS232_OPTION", Nothing),
+                    Global.AppContext.AppContext.LoadPhrase("frmSetCom", "ExternalKnobCommunicationType_TCPIP_OPTION", Nothing)
                 }
                 Return New StandardValuesCollection(lst)
             End Function

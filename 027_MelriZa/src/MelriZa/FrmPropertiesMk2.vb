@@ -41,8 +41,8 @@ Partial Public Class frmProperties
 
         SetFormTitleBasedOnSelectedControlSituation()
         ' Button captions come from localized items and are trimmed of surrounding spaces.
-        apply_command.Text = Trim(AppContext.AppContext.Items("frmProp", "APPLY_COMMAND", Nothing))
-        exit_Command.Text = Trim(AppContext.AppContext.Items("frmProp", "EXIT_COMMAND", Nothing))
+        apply_command.Text = Trim(AppContext.AppContext.LoadPhrase("frmProp", "APPLY_COMMAND", Nothing))
+        exit_Command.Text = Trim(AppContext.AppContext.LoadPhrase("frmProp", "EXIT_COMMAND", Nothing))
     End Sub
 
     Public Sub SetFormTitleBasedOnSelectedControlSituation()

@@ -356,21 +356,21 @@ Public Class LogClass
             'SAVE ASK!!
             If CustomLogFileName And Not MidSave And Not Splitted And Not GetFreezeRayStatus() Then
                 If logETL And Not MidSave Then
-                    If Not SalvaFile(AppContext.AppContext.MainForm, finalETLFileName, AppContext.AppContext.GetCaptionString("CmdOpenFile", "SAVE_LOG_TITLE", Nothing), ETLLOGNAME, "ETL", "", percorso_eccezione, True) Then
+                    If Not SalvaFile(AppContext.AppContext.MainForm, finalETLFileName, AppContext.AppContext.LoadPhrase("CmdOpenFile", "SAVE_LOG_TITLE", Nothing), ETLLOGNAME, "ETL", "", percorso_eccezione, True) Then
                         finalETLFileName = ""
                         ETLLOGNAME = ""
                     End If
                 End If
 
                 If logEBL Then
-                    If Not SalvaFile(AppContext.AppContext.MainForm, finalEBLFileName, AppContext.AppContext.GetCaptionString("CmdOpenFile", "SAVE_LOG_TITLE", Nothing), EBLLOGNAME, "EBL", "", percorso_eccezione, True) Then
+                    If Not SalvaFile(AppContext.AppContext.MainForm, finalEBLFileName, AppContext.AppContext.LoadPhrase("CmdOpenFile", "SAVE_LOG_TITLE", Nothing), EBLLOGNAME, "EBL", "", percorso_eccezione, True) Then
                         finalEBLFileName = ""
                         EBLLOGNAME = ""
                     End If
                 End If
 
                 If logMDF And Not MidSave Then
-                    If Not SalvaFile(AppContext.AppContext.MainForm, finalMDFFileName, AppContext.AppContext.GetCaptionString("CmdOpenFile", "SAVE_LOG_TITLE", Nothing), mdfLogName, MDFEXTENSION, "", percorso_eccezione, True) Then
+                    If Not SalvaFile(AppContext.AppContext.MainForm, finalMDFFileName, AppContext.AppContext.LoadPhrase("CmdOpenFile", "SAVE_LOG_TITLE", Nothing), mdfLogName, MDFEXTENSION, "", percorso_eccezione, True) Then
                         finalMDFFileName = ""
                         mdfLogName = ""
                     End If

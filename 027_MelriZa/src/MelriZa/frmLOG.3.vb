@@ -413,7 +413,7 @@ Partial Public Class frmLog
                 ' a playback error is only printed, so it cannot keep the form from closing.
                 If GetFreezeRayStatus() = True Then
                     Try
-                        AppAccessors.AppGateway.Computer.Audio.Play(My.Resources.LoggerStart, AudioPlayMode.Background)
+                        My.Computer.Audio.Play(My.Resources.LoggerStart, AudioPlayMode.Background)
                     Catch ex As Exception
                         SuperDebugPrint(ex.Message)
                     End Try

@@ -14,7 +14,7 @@ Partial Public Class frmLog
     Private Sub LoadLogForm(ByVal sender As Object, ByVal e As System.EventArgs)
 
         'Carica lingua
-        Carico_lingua_form(AppContext.AppContext.LanguageOption, OperatorName, Me, "frmLog", True)
+        Carico_lingua_form(AppContext.AppContext.LanguageData, OperatorName, Me, "frmLog", True)
         Call ATTIVA_CFG_LOG()
 
         Dim cn_table As String = ""
@@ -113,8 +113,8 @@ Partial Public Class frmLog
         For Each NomeDelDevice In NomiDeviceDellaSchermataCorrente
             ' Each suggestion is a template "{ NAME , [placeholder] }", and the user must replace
             ' the translated placeholder with a channel.
-            ConditionTextBox.AutoCompleteCustomSource.Add("{ " & NomeDelDevice & " , [" & AppContext.AppContext.GetTranslation("frmLog", "SUGGESTEDCHANNEL", Nothing) & "] }")
-            ConditionResultTextBoxAlternativeInterval.AutoCompleteCustomSource.Add("{ " & NomeDelDevice & " , [" & AppContext.AppContext.GetTranslation("frmLog", "SUGGESTEDCHANNEL", Nothing) & "] }")
+            ConditionTextBox.AutoCompleteCustomSource.Add("{ " & NomeDelDevice & " , [" & AppContext.AppContext.LoadPhrase("frmLog", "SUGGESTEDCHANNEL", Nothing) & "] }")
+            ConditionResultTextBoxAlternativeInterval.AutoCompleteCustomSource.Add("{ " & NomeDelDevice & " , [" & AppContext.AppContext.LoadPhrase("frmLog", "SUGGESTEDCHANNEL", Nothing) & "] }")
         Next
         ConditionTextBox.AutoCompleteMode = Windows.Forms.AutoCompleteMode.Suggest
         ConditionResultTextBoxAlternativeInterval.AutoCompleteMode = Windows.Forms.AutoCompleteMode.Suggest
@@ -127,8 +127,8 @@ Partial Public Class frmLog
         AbilitaDisabilitaAlternateInteval()
 
         'Using tooltip in sw
-        HintToolTip().SetToolTip(ConditionTextBox, AppContext.AppContext.GetTranslation("ToolTip", "LOGTRIGGERCONDITION", Nothing))
-        HintToolTip().SetToolTip(ConditionTextBoxAlternativeInterval, AppContext.AppContext.GetTranslation("ToolTip", "ALTERNATIVEINTERVALTRIGGERCONDITION", Nothing))
+        HintToolTip().SetToolTip(ConditionTextBox, AppContext.AppContext.LoadPhrase("ToolTip", "LOGTRIGGERCONDITION", Nothing))
+        HintToolTip().SetToolTip(ConditionTextBoxAlternativeInterval, AppContext.AppContext.LoadPhrase("ToolTip", "ALTERNATIVEINTERVALTRIGGERCONDITION", Nothing))
 
         Dim result As String = ""
         ' This is the fallback folder in the data directory's USER\<device>.USR.

@@ -226,7 +226,7 @@ Partial Public Class frmLog
                     AppContext.AppContext.PrintState = True
 
                     MelriZaCommonModule.RetryCount = -1
-                    AppAccessors.AppGateway.Forms.frmDeviceChannel.ShowDialog(AppAccessors.AppGateway.Forms.frmMDI)
+                    My.Forms.frmDeviceChannel.ShowDialog(My.Forms.frmMDI)
 
                     AppContext.AppContext.PrintState = bStampaVecchioStato
 

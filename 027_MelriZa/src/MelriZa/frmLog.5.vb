@@ -11,10 +11,10 @@ Partial Public Class frmLog
 
     Private Sub OnChooseDirectoryClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OutputDirectoryBrowse.Click
         Dim frmdlg As New FolderBrowserDialog
-        frmdlg.Description = AppContext.AppContext.Translate("CmdOpenFile", "SAVE_LOGDIRECTORY_TITLE", Nothing)
+        frmdlg.Description = AppContext.AppContext.LoadPhrase("CmdOpenFile", "SAVE_LOGDIRECTORY_TITLE", Nothing)
         ' Preselect the stored folder only if it still exists on disk.
         If System.IO.Directory.Exists(_logDirectory) Then frmdlg.SelectedPath = _logDirectory
-        Dim result As DialogResult = frmdlg.ShowDialog(AppAccessors.AppGateway.Forms.frmMDI)
+        Dim result As DialogResult = frmdlg.ShowDialog(My.Forms.frmMDI)
         If result = Windows.Forms.DialogResult.OK Then
             _logDirectory = frmdlg.SelectedPath
             RinfrescaOutputdirectoryValue(_logDirectory)
@@ -23,7 +23,7 @@ Partial Public Class frmLog
     Private Sub OnChooseColorClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MarkerColorCommand.Click
         Dim frmdlg As New ColorDialog
         frmdlg.Color = MarkerColorPreview.BackColor
-        Dim result As DialogResult = frmdlg.ShowDialog(AppAccessors.AppGateway.Forms.frmMDI)
+        Dim result As DialogResult = frmdlg.ShowDialog(My.Forms.frmMDI)
         If result = Windows.Forms.DialogResult.OK Then
             MarkerColorPreview.BackColor = frmdlg.Color
         End If

@@ -58,7 +58,7 @@ Namespace MelriZa
                 Case 3 '128 bit (Reserved)
             End Select
 
-            RifCtlSrc.VarAddressAndSize.CalcolaIndirizzoASize(gLW5RSrSGkRMrniuSOLR.AppContext.ElfCommAllInOne(0).ECTCommObj, RifCtlSrc.DbMisBasePuro_get(), MelriZaCommonModule.IsGridVisible, Src, 0)
+            RifCtlSrc.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.AppContext.Devices(0).ECTCommObj, RifCtlSrc.DbMisBasePuro_get(), MelriZaCommonModule.IsGridVisible, Src, 0)
             ' This is set after the address is recomputed, so the typed size is the last value
             ' written.
             RifCtlSrc.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = DimensioneMemoria2
@@ -72,7 +72,7 @@ Namespace MelriZa
                 FormController.ActiveControl.LarghezzaTestoV = 0
                 _hasChanges = True
             End If
-            If Not gLW5RSrSGkRMrniuSOLR.AppContext.ElfCommAllInOne(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Or RifCtlSrc.VarAddressAndSize.VarSource.Type = CalneZa.ECTConst.AddressType.StaticTable Then 'Se FullAddress-><0x00000000> altrimenti <Testo Link>
+            If Not AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Or RifCtlSrc.VarAddressAndSize.VarSource.Type = CalneZa.ECTConst.AddressType.StaticTable Then 'Se FullAddress-><0x00000000> altrimenti <Testo Link>
                 ' Hex gives upper case with no leading zeros, so address 6699 becomes "0x1A2B".
                 FormController.ActiveControl.CustomTitle = "0x" & Hex(RifCtlSrc.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue())
                 ' Str puts a leading space before positive numbers and Trim drops it, so index 5
@@ -91,7 +91,7 @@ Namespace MelriZa
 
         Public Function contenuto_memadr_ok() As Boolean
             ' ELF-oriented devices take any text as a link, so no format check is made.
-            If gLW5RSrSGkRMrniuSOLR.AppContext.ElfCommAllInOne(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented = True Then
+            If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented = True Then
                 contenuto_memadr_ok = True
                 Exit Function
             End If

@@ -185,7 +185,7 @@ Partial Public Class frmProperties
             _simulatorGrid.Rows(11).Cells(VarsColumn).Value = .StoreToCalibration1Enable
 
 
-            _simulatorGrid.Rows(11).Cells(VarsColumn).ToolTipText = AppContext.AppContext.Translate("frmProp", "TOOLTIP_STOREENABLE", Nothing)
+            _simulatorGrid.Rows(11).Cells(VarsColumn).ToolTipText = AppContext.AppContext.LoadPhrase("frmProp", "TOOLTIP_STOREENABLE", Nothing)
             ' The store-enable flag is editable only while the store map is visible.
             _simulatorGrid.Rows(11).Cells(VarsColumn).ReadOnly = Not (.StoreMapVisibility)
             _simulatorGrid.Rows(11).Visible = True

@@ -195,7 +195,7 @@ Partial Public Class frmProperties
                                     AppContext.AppContext.Frozen = True
 
                                     MelriZaCommonModule.RetryCount = FormController.ActiveControl.windowindex
-                                    AppGateway.Forms.frmDeviceChannel.ShowDialog(Me)
+                                    My.Forms.frmDeviceChannel.ShowDialog(Me)
                                     AppContext.AppContext.Frozen = myfroz
                                     AbilitaTimer()
 

@@ -130,78 +130,78 @@ Public Class frmSetCom
         '------------------------------------------
         Dim prevval As Double
         '------------------------------------------
-        formUI.RemoteDeviceManager.SetGeneralSetting("SerialPortAddress", New JalroTec(AppData.ComPort.ToString))
+        AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("SerialPortAddress", New JalroTec(AppData.ComPort.ToString))
         ' The port and baud indexes already sit in AppData from the change handlers. Here all four
         ' are stored as the general settings that the cancel path reads back.
-        formUI.RemoteDeviceManager.SetGeneralSetting("SerialPortBaudRate", New JalroTec(AppData.BaudRate.ToString))
-        formUI.RemoteDeviceManager.SetGeneralSetting("ASAPSerialPortAddress", New JalroTec(AppData.AsapComPort.ToString))
-        formUI.RemoteDeviceManager.SetGeneralSetting("ASAPSerialPortBaudRate", New JalroTec(AppData.AsapBaudRate.ToString))
+        AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("SerialPortBaudRate", New JalroTec(AppData.BaudRate.ToString))
+        AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("ASAPSerialPortAddress", New JalroTec(AppData.AsapComPort.ToString))
+        AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("ASAPSerialPortBaudRate", New JalroTec(AppData.AsapBaudRate.ToString))
         AppData.LearnEnabled = BoolToInt01(learnEnable.Checked)
-        formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "Learn", "Enabled", AppData.LearnEnabled, False, False)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "Learn", "Enabled", AppData.LearnEnabled, False, False)
         RuntimeOptions.LOG_SAVE_CUSTOM = CustomLogSaveCheck.Checked
         RuntimeOptions.CancellaChannelsTagNotInRecording = RemoveDuplicateChannelsFromRecordingCheck.Checked
         If RuntimeOptions.LOG_SAVE_CUSTOM Then
-            formUI.RemoteDeviceManager.SetGeneralSetting("CustomLogFileName", New JalroTec(Boolean.TrueString))
+            AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("CustomLogFileName", New JalroTec(Boolean.TrueString))
         Else
-            formUI.RemoteDeviceManager.SetGeneralSetting("CustomLogFileName", New JalroTec(Boolean.FalseString))
+            AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("CustomLogFileName", New JalroTec(Boolean.FalseString))
         End If
         If RuntimeOptions.CancellaChannelsTagNotInRecording Then
-            formUI.RemoteDeviceManager.SetGeneralSetting("RemoveDuplicateChannelsFromRecording", New JalroTec(Boolean.TrueString))
+            AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("RemoveDuplicateChannelsFromRecording", New JalroTec(Boolean.TrueString))
         Else
-            formUI.RemoteDeviceManager.SetGeneralSetting("RemoveDuplicateChannelsFromRecording", New JalroTec(Boolean.FalseString))
+            AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("RemoveDuplicateChannelsFromRecording", New JalroTec(Boolean.FalseString))
         End If
         RuntimeOptions.ASYNC_ENA = AsyncCheck.Checked
-        If RuntimeOptions.ASYNC_ENA Then formUI.RemoteDeviceManager.SetGeneralSetting("Async", New JalroTec(Boolean.TrueString)) Else formUI.RemoteDeviceManager.SetGeneralSetting("Async", New JalroTec(Boolean.FalseString))
+        If RuntimeOptions.ASYNC_ENA Then AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("Async", New JalroTec(Boolean.TrueString)) Else AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("Async", New JalroTec(Boolean.FalseString))
 
         MelriZaCommonModule.DisplayPreviewEnable = BoolToInt01(DisplayPreviewEnable.Checked)
-        formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DisplayPreviewImage", "Enabled", MelriZaCommonModule.DisplayPreviewEnable, False, False)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DisplayPreviewImage", "Enabled", MelriZaCommonModule.DisplayPreviewEnable, False, False)
         AppData.DockedTabsEnabled = BoolToInt01(ActivateDockedTabs.Checked)
-        formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DockedTabs", "Enabled", AppData.DockedTabsEnabled, False, False)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DockedTabs", "Enabled", AppData.DockedTabsEnabled, False, False)
         DockManager.RefreshDockedTabs()
         ' Settings inside an If block are saved, and their refresh routines called, only when the
         ' value differs from AppData. The options outside such blocks are saved on every OK.
         If AppData.EditorShowAllBP <> (BoolToInt01(showAllBpCheck.Checked)) Then
             AppData.EditorShowAllBP = (BoolToInt01(showAllBpCheck.Checked))
-            formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "EditorShowAllBP", "Enabled", AppData.EditorShowAllBP, False, False)
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "EditorShowAllBP", "Enabled", AppData.EditorShowAllBP, False, False)
             formUI.RefreshBreakpoints()
             EditorManager.RefreshShowAllBP()
         End If
 
         If AppData.EditorDynamicEditPoint <> (BoolToInt01(IlPuntoDiModificaSegueIlPuntoDiLavoro.Checked)) Then
             AppData.EditorDynamicEditPoint = (BoolToInt01(IlPuntoDiModificaSegueIlPuntoDiLavoro.Checked))
-            formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "Editor_Dynamic_Edit_Point", "Enabled", AppData.EditorDynamicEditPoint, False, False)
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "Editor_Dynamic_Edit_Point", "Enabled", AppData.EditorDynamicEditPoint, False, False)
             EditorManager.RefreshDynamicEditPoint()
         End If
 
         If AppData.ConfirmChangesOnline <> (BoolToInt01(F8online.Checked)) Then
             AppData.ConfirmChangesOnline = (BoolToInt01(F8online.Checked))
-            formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ConfirmCalibrationArrayChange_Online", "Enabled", AppData.ConfirmChangesOnline, False, False)
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ConfirmCalibrationArrayChange_Online", "Enabled", AppData.ConfirmChangesOnline, False, False)
             EditorManager.RefreshConfirmMode()
             formUI.UpdateCalibrationConfirmMode()
         End If
         If AppData.ConfirmChangesOffline <> (BoolToInt01(F8offline.Checked)) Then
             AppData.ConfirmChangesOffline = (BoolToInt01(F8offline.Checked))
-            formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ConfirmCalibrationArrayChange_Offline", "Enabled", AppData.ConfirmChangesOffline, False, False)
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ConfirmCalibrationArrayChange_Offline", "Enabled", AppData.ConfirmChangesOffline, False, False)
             EditorManager.RefreshConfirmMode()
             formUI.UpdateCalibrationConfirmMode()
         End If
         If AppData.ValueSliderEnabled <> (BoolToInt01(ValueSliderEnable.Checked)) Then
             AppData.ValueSliderEnabled = (BoolToInt01(ValueSliderEnable.Checked))
-            formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ValueSlider", "Enabled", AppData.ValueSliderEnabled, False, False)
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ValueSlider", "Enabled", AppData.ValueSliderEnabled, False, False)
         End If
         If MaxModPerc.Value <> AppData.SliderValueMaxChangeStep Then
             AppData.SliderValueMaxChangeStep = MaxModPerc.Value
-            formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "SliderValueMaxChangeStep", "Value", AppData.SliderValueMaxChangeStep, False, False)
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "SliderValueMaxChangeStep", "Value", AppData.SliderValueMaxChangeStep, False, False)
         End If
         If AppData.ImmediateValueChanges <> (BoolToInt01(MOUSE_OR_SLIDER_DRIVEN_CHANGES_IN_THE_EDIT_BOX_ARE_IMMEDIATELY_APPLIED.Checked)) Then
             AppData.ImmediateValueChanges = (BoolToInt01(MOUSE_OR_SLIDER_DRIVEN_CHANGES_IN_THE_EDIT_BOX_ARE_IMMEDIATELY_APPLIED.Checked))
-            formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "MouseOrSliderDrivenChangesToAValueInTheEditBoxAreAppliedImmediately", "Enabled", AppData.ImmediateValueChanges, False, False)
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "MouseOrSliderDrivenChangesToAValueInTheEditBoxAreAppliedImmediately", "Enabled", AppData.ImmediateValueChanges, False, False)
         End If
 
         AppData.QuickPropertyAccessEnabled = BoolToInt01(QuickPropertyAccess.Checked)
-        formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "QuickPropertyAccess", "Enabled", AppData.QuickPropertyAccessEnabled, False, False)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "QuickPropertyAccess", "Enabled", AppData.QuickPropertyAccessEnabled, False, False)
         AppData.DefaultDatabaseSynchronizationMode = BoolToInt01(DefaultDbAlignment.Checked)
-        formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DefaultDatabaseSynchronizationMode", "Enabled", AppData.DefaultDatabaseSynchronizationMode, False, False)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DefaultDatabaseSynchronizationMode", "Enabled", AppData.DefaultDatabaseSynchronizationMode, False, False)
         ' Val gives 0 for text that is not a number. Empty or invalid text therefore falls back to
         ' 150, as does anything above 500: "0" or "abc" saves 150, while "300" saves 300.
         prevval = Val(DisplayPreviewImageMaxSize.Text)
@@ -213,22 +213,22 @@ Public Class frmSetCom
         End If
 
         ' Str(150) is " 150", and Trim stores "150".
-        formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DisplayPreviewImage", "MaxSize", Trim(Str(MelriZaCommonModule.DisplayPreviewImageMaxSize)), False, False)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DisplayPreviewImage", "MaxSize", Trim(Str(MelriZaCommonModule.DisplayPreviewImageMaxSize)), False, False)
         AppData.DisablePotAfterStore = BoolToInt01(PotOffAfterStore.Checked)
-        formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DisablePotAfterStore", "Enabled", AppData.DisablePotAfterStore, False, False)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DisablePotAfterStore", "Enabled", AppData.DisablePotAfterStore, False, False)
 
         AppData.SerialPortsEnable = EnableSerialPorts.Checked
         If AppData.SerialPortsEnable Then
-            formUI.RemoteDeviceManager.SetGeneralSetting("SerialPortsEnable", New JalroTec(Boolean.TrueString))
+            AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("SerialPortsEnable", New JalroTec(Boolean.TrueString))
         Else
-            formUI.RemoteDeviceManager.SetGeneralSetting("SerialPortsEnable", New JalroTec(Boolean.FalseString))
+            AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("SerialPortsEnable", New JalroTec(Boolean.FalseString))
         End If
 
         ' 1 stores TCP and 0 stores serial, the same mapping the load code uses to check the radio
         ' buttons.
         AppConfig.ExternalKnobsType = BoolToInt01(tcptype.Checked)
 
-        formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ExternalKnobs", "Type", AppConfig.ExternalKnobsType, False, False)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ExternalKnobs", "Type", AppConfig.ExternalKnobsType, False, False)
 
 
         Try
@@ -243,13 +243,13 @@ Public Class frmSetCom
         ' Ports outside 1024–49151, the registered port range, also fall back to 2020. For
         ' example, "80" or an empty box (Val 0) becomes 2020, and "5000" is kept.
         If AppConfig.ExternalKnobsPort < 1024 Or AppConfig.ExternalKnobsPort > 49151 Then AppConfig.ExternalKnobsPort = 2020
-        formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ExternalKnobs", "Port", AppConfig.ExternalKnobsPort, False, False)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ExternalKnobs", "Port", AppConfig.ExternalKnobsPort, False, False)
 
         ' A new column count rebuilds, in every window, the controls that are CtrlAggiornabile
         ' with tipo 6. Other controls are left as they are.
         If AppData.PotSideGridColumns <> PotSideGridColumnCount.Value Then
             AppData.PotSideGridColumns = PotSideGridColumnCount.Value
-            formUI.SharedData.Salva_Settaggi(formUI.RemoteInterface, formUI.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "Pot", "SideGridColumnCount", AppData.PotSideGridColumns, False, False)
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "Pot", "SideGridColumnCount", AppData.PotSideGridColumns, False, False)
             'Rigeneriamo gli strumenti
             For Each columns1 As Dictionary(Of Integer, TalvaLor.CtrlWinClass) In AppData.ControlsByWindow.Values
                 For Each ee5 As TalvaLor.CtrlWinClass In columns1.Values
@@ -281,10 +281,10 @@ Public Class frmSetCom
 
         ' TryParse leaves 0 when a setting is missing or not numeric, so a bad stored value
         ' restores index 0.
-        Integer.TryParse(formUI.RemoteDeviceManager.GetGeneralSetting("SerialPortAddress", "0").settingValue, existcom)
-        Integer.TryParse(formUI.RemoteDeviceManager.GetGeneralSetting("SerialPortBaudRate", "0").settingValue, existbaud)
-        Integer.TryParse(formUI.RemoteDeviceManager.GetGeneralSetting("ASAPSerialPortAddress", "0").settingValue, asapexistcom)
-        Integer.TryParse(formUI.RemoteDeviceManager.GetGeneralSetting("ASAPSerialPortBaudRate", "0").settingValue, asapexistbaud)
+        Integer.TryParse(AppContext.AppContext.RemoteDeviceManager.GetGeneralSetting("SerialPortAddress", "0").settingValue, existcom)
+        Integer.TryParse(AppContext.AppContext.RemoteDeviceManager.GetGeneralSetting("SerialPortBaudRate", "0").settingValue, existbaud)
+        Integer.TryParse(AppContext.AppContext.RemoteDeviceManager.GetGeneralSetting("ASAPSerialPortAddress", "0").settingValue, asapexistcom)
+        Integer.TryParse(AppContext.AppContext.RemoteDeviceManager.GetGeneralSetting("ASAPSerialPortBaudRate", "0").settingValue, asapexistbaud)
         'rollback dei radio button eventualmente utilizzati
         AppData.ComPort = existcom
         AppData.BaudRate = existbaud

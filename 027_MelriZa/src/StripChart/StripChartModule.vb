@@ -526,7 +526,7 @@ Namespace StripChart
                 ' put back.
                 AppContext.AppContext.Q8PrxqlCDJL = True
 
-                AppAccessors.AppGateway.Forms.p8orCJlyuCq().ShowDialog(AppAccessors.AppGateway.Forms.frmMDI)
+                My.Forms.p8orCJlyuCq().ShowDialog(My.Forms.frmMDI)
 
                 AppContext.AppContext.Q8PrxqlCDJL = _modifica_ammessa
 
@@ -741,7 +741,7 @@ Namespace StripChart
                 Dim _modifica_ammessa As Boolean = AppContext.AppContext.Q8PrxqlCDJL
                 AppContext.AppContext.Q8PrxqlCDJL = True
 
-                intervalList.ShowDialog(AppAccessors.AppGateway.Forms.frmMDI)
+                intervalList.ShowDialog(My.Forms.frmMDI)
 
                 AppContext.AppContext.Q8PrxqlCDJL = _modifica_ammessa
 
@@ -1327,21 +1327,21 @@ Namespace StripChart
 
                 ChartControl.Visible = True
 
-                _owner.ContentPanel.ROLLTOOLBAR_R_PROP_BUTTON.Text = Trim(AppContext.AppContext.m0FrSNhrYS5("frmWinEditor", "ROLLBUTTON1", Nothing))
-                _owner.ContentPanel.ROLLTOOLBAR_R_CONTINUO_BUTTON.Text = Trim(AppContext.AppContext.m0FrSNhrYS5("frmWinEditor", "ROLLBUTTON2", Nothing))
-                _owner.ContentPanel.ROLLTOOLBAR_R_SINGOLO_MULTIPLO_BUTTON.Text = Trim(AppContext.AppContext.m0FrSNhrYS5("frmWinEditor", "ROLLBUTTON3", Nothing))
-                _owner.ContentPanel.ROLLTOOLBAR_R_INTERVALLO_BUTTON.Text = Trim(AppContext.AppContext.m0FrSNhrYS5("frmWinEditor", "ROLLBUTTON4", Nothing))
-                _owner.ContentPanel.ROLLTOOLBAR_R_PAUSA_BUTTON.Text = Trim(AppContext.AppContext.m0FrSNhrYS5("frmWinEditor", "ROLLBUTTON5", Nothing))
-                _owner.ContentPanel.ROLLTOOLBAR_R_LEGENDA_BUTTON.Text = Trim(AppContext.AppContext.m0FrSNhrYS5("frmWinEditor", "ROLLBUTTON10", Nothing))
-                _owner.ContentPanel.ROLLTOOLBAR_R_ESCI_BUTTON.Text = Trim(AppContext.AppContext.m0FrSNhrYS5("frmWinEditor", "ROLLBUTTON6", Nothing))
-                _owner.ContentPanel.ROLLTOOLBAR_R_ZOOM_IN_BUTTON.Text = Trim(AppContext.AppContext.m0FrSNhrYS5("frmWinEditor", "ROLLBUTTON7", Nothing))
-                _owner.ContentPanel.ROLLTOOLBAR_R_ZOOM_OUT_BUTTON.Text = Trim(AppContext.AppContext.m0FrSNhrYS5("frmWinEditor", "ROLLBUTTON8", Nothing))
-                _owner.ContentPanel.ROLLTOOLBAR_R_SNAPSHOT_BUTTON.Text = Trim(AppContext.AppContext.m0FrSNhrYS5("frmWinEditor", "ROLLBUTTON9", Nothing))
-                _owner.ContentPanel.ROLLTOOLBAR_R_GALLERYTAB.Text = Trim(AppContext.AppContext.m0FrSNhrYS5("frmWinEditor", "ROLLGALLERYTAB", Nothing))
-                _owner.ContentPanel.LegendDockModeTop.Text = AppContext.AppContext.m0FrSNhrYS5("frmWinEditor", "LEGEND_DOCKMODE_TOP", Nothing)
-                _owner.ContentPanel.LegendDockModeRight.Text = AppContext.AppContext.m0FrSNhrYS5("frmWinEditor", "LEGEND_DOCKMODE_RIGHT", Nothing)
-                _owner.ContentPanel.LegendDockModeBottom.Text = AppContext.AppContext.m0FrSNhrYS5("frmWinEditor", "LEGEND_DOCKMODE_BOTTOM", Nothing)
-                _owner.ContentPanel.LegendDockModeLeft.Text = AppContext.AppContext.m0FrSNhrYS5("frmWinEditor", "LEGEND_DOCKMODE_LEFT", Nothing)
+                _owner.ContentPanel.ROLLTOOLBAR_R_PROP_BUTTON.Text = Trim(AppContext.AppContext.LoadPhrase("frmWinEditor", "ROLLBUTTON1", Nothing))
+                _owner.ContentPanel.ROLLTOOLBAR_R_CONTINUO_BUTTON.Text = Trim(AppContext.AppContext.LoadPhrase("frmWinEditor", "ROLLBUTTON2", Nothing))
+                _owner.ContentPanel.ROLLTOOLBAR_R_SINGOLO_MULTIPLO_BUTTON.Text = Trim(AppContext.AppContext.LoadPhrase("frmWinEditor", "ROLLBUTTON3", Nothing))
+                _owner.ContentPanel.ROLLTOOLBAR_R_INTERVALLO_BUTTON.Text = Trim(AppContext.AppContext.LoadPhrase("frmWinEditor", "ROLLBUTTON4", Nothing))
+                _owner.ContentPanel.ROLLTOOLBAR_R_PAUSA_BUTTON.Text = Trim(AppContext.AppContext.LoadPhrase("frmWinEditor", "ROLLBUTTON5", Nothing))
+                _owner.ContentPanel.ROLLTOOLBAR_R_LEGENDA_BUTTON.Text = Trim(AppContext.AppContext.LoadPhrase("frmWinEditor", "ROLLBUTTON10", Nothing))
+                _owner.ContentPanel.ROLLTOOLBAR_R_ESCI_BUTTON.Text = Trim(AppContext.AppContext.LoadPhrase("frmWinEditor", "ROLLBUTTON6", Nothing))
+                _owner.ContentPanel.ROLLTOOLBAR_R_ZOOM_IN_BUTTON.Text = Trim(AppContext.AppContext.LoadPhrase("frmWinEditor", "ROLLBUTTON7", Nothing))
+                _owner.ContentPanel.ROLLTOOLBAR_R_ZOOM_OUT_BUTTON.Text = Trim(AppContext.AppContext.LoadPhrase("frmWinEditor", "ROLLBUTTON8", Nothing))
+                _owner.ContentPanel.ROLLTOOLBAR_R_SNAPSHOT_BUTTON.Text = Trim(AppContext.AppContext.LoadPhrase("frmWinEditor", "ROLLBUTTON9", Nothing))
+                _owner.ContentPanel.ROLLTOOLBAR_R_GALLERYTAB.Text = Trim(AppContext.AppContext.LoadPhrase("frmWinEditor", "ROLLGALLERYTAB", Nothing))
+                _owner.ContentPanel.LegendDockModeTop.Text = AppContext.AppContext.LoadPhrase("frmWinEditor", "LEGEND_DOCKMODE_TOP", Nothing)
+                _owner.ContentPanel.LegendDockModeRight.Text = AppContext.AppContext.LoadPhrase("frmWinEditor", "LEGEND_DOCKMODE_RIGHT", Nothing)
+                _owner.ContentPanel.LegendDockModeBottom.Text = AppContext.AppContext.LoadPhrase("frmWinEditor", "LEGEND_DOCKMODE_BOTTOM", Nothing)
+                _owner.ContentPanel.LegendDockModeLeft.Text = AppContext.AppContext.LoadPhrase("frmWinEditor", "LEGEND_DOCKMODE_LEFT", Nothing)
 
                 _owner.ContentPanel.LegendDockModeTop.Checked = False
                 _owner.ContentPanel.LegendDockModeRight.Checked = False
@@ -2008,7 +2008,7 @@ Namespace StripChart
                 ' GET TIME LAPSE FROM SCREEN FORM ACTIVATION
                 '==================================================================
                 Dim currentTick As Long
-                currentTick = AppAccessors.AppGateway.Computer.Clock.TickCount
+                currentTick = My.Computer.Clock.TickCount
 
                 Dim Rott_Main_Time As Double
                 ' X values are seconds since the reference tick kCeraFEvBTv. A tick difference of

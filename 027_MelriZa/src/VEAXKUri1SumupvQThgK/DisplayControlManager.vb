@@ -334,7 +334,7 @@ Partial Friend Class DisplayController
     End Function
 
     Public Sub MeasureText(ByVal iFont As Font, ByVal s As String, ByRef iWidth As Integer, ByRef iHeight As Integer)
-        Dim ResultingSize As System.Drawing.SizeF = MessageBoxHelper.MeasureTextSize(gLW5RSrSGkRMrniuSOLR.AppContext.DrawingSurface, s, iFont)
+        Dim ResultingSize As System.Drawing.SizeF = MessageBoxHelper.MeasureTextSize(AppContext.AppContext.DrawingSurface, s, iFont)
 
         ' The implicit conversion to Integer rounds to nearest, with ties to even. For example,
         ' 12.5 gives 12 and 13.5 gives 14.
@@ -467,10 +467,10 @@ Partial Friend Class DisplayController
         ' An empty string is returned both when the key is unknown and when no tooltip is set.
         If MustChange Then
             'Tooltip già settato
-            If AppGateway.Forms.frmMDI.MdiSuperTooltip.GetSuperTooltip(TheControl) Is Nothing Then
+            If My.Forms.frmMDI.MdiSuperTooltip.GetSuperTooltip(TheControl) Is Nothing Then
                 Return ""
             Else
-                Return AppGateway.Forms.frmMDI.MdiSuperTooltip.GetSuperTooltip(TheControl).BodyText
+                Return My.Forms.frmMDI.MdiSuperTooltip.GetSuperTooltip(TheControl).BodyText
             End If
         End If
         Return ""
@@ -492,7 +492,7 @@ Partial Friend Class DisplayController
             texttooltip = New SuperTooltipInfo()
             texttooltip.Color = eTooltipColor.System
 
-            f = New Font(AppGateway.Forms.frmMDI.Font, FontStyle.Regular)
+            f = New Font(My.Forms.frmMDI.Font, FontStyle.Regular)
 
             ' The bitmap exists only to give a Graphics surface for measuring. It is disposed
             ' together with the font right after use.
@@ -516,7 +516,7 @@ Partial Friend Class DisplayController
             texttooltip.CustomSize = New Size(CInt(sz.Width) + 4, CInt(sz.Height) + 4)
 
             texttooltip.BodyText = ByVal_s
-            AppGateway.Forms.frmMDI.MdiSuperTooltip.SetSuperTooltip(ca, texttooltip)
+            My.Forms.frmMDI.MdiSuperTooltip.SetSuperTooltip(ca, texttooltip)
 
             For Each c In ca.Controls
                 ' Each child gets its own SuperTooltipInfo, built from a fresh measurement.
@@ -525,7 +525,7 @@ Partial Friend Class DisplayController
         Else
 
             'Annullo il Tooltip: devo annullare il testo di tooltip ricorsivamente all'interno dei figli
-            AppGateway.Forms.frmMDI.MdiSuperTooltip.SetSuperTooltip(ca, Nothing)
+            My.Forms.frmMDI.MdiSuperTooltip.SetSuperTooltip(ca, Nothing)
             For Each c In ca.Controls
                 ApplyTooltipRecursive(c, ByVal_s)
             Next c
@@ -668,7 +668,7 @@ Partial Friend Class DisplayController
 
     Public Function GetMinLimit(ByVal ByVal_NUCLEOBaseClass As CtrlWinClass) As Double
         ' The byte count always comes from the first device, Devices(0).
-        Dim nbytes As Integer = gLW5RSrSGkRMrniuSOLR.AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(ByVal_NUCLEOBaseClass, gLW5RSrSGkRMrniuSOLR.AppContext.Devices(0).ECTCommObj.DevIDVAR(ByVal_NUCLEOBaseClass.DbMisBasePuro_get()).ElfOriented)
+        Dim nbytes As Integer = AppContext.AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(ByVal_NUCLEOBaseClass, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ByVal_NUCLEOBaseClass.DbMisBasePuro_get()).ElfOriented)
         Dim d1 As Double = ByVal_NUCLEOBaseClass.PotLimMinCustom_NOT_scaled
 
         ' For signed, non-float variables, the raw limit is passed by reference with an all-ones
@@ -683,7 +683,7 @@ Partial Friend Class DisplayController
     End Function
 
     Public Function GetMaxLimit(ByVal ByVal_NUCLEOBaseClass As CtrlWinClass) As Double
-        Dim nbytes As Integer = gLW5RSrSGkRMrniuSOLR.AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(ByVal_NUCLEOBaseClass, gLW5RSrSGkRMrniuSOLR.AppContext.Devices(0).ECTCommObj.DevIDVAR(ByVal_NUCLEOBaseClass.DbMisBasePuro_get()).ElfOriented)
+        Dim nbytes As Integer = AppContext.AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(ByVal_NUCLEOBaseClass, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ByVal_NUCLEOBaseClass.DbMisBasePuro_get()).ElfOriented)
         Dim d2 As Double = ByVal_NUCLEOBaseClass.PotLimMaxCustom_NOT_scaled
 
         ' Unlike GetMinLimit, the conversion here depends only on the signed check and not on

@@ -13,7 +13,7 @@ Partial Friend Class DisplayController
         If e.Button = MouseButtons.Left Then
             ' Adding the picture box offset turns picture coordinates into coordinates on its
             ' parent.
-            If CalibrationTools.IsLocked And MelriZaCommonModule.FormStates(FormIndex).Sottomodalita_comunicazione <> DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then ShowPopupAt(gLW5RSrSGkRMrniuSOLR.AppContext.MainForm, FrontPictureBox.Left + e.X, FrontPictureBox.Top + e.Y)
+            If CalibrationTools.IsLocked And MelriZaCommonModule.FormStates(FormIndex).Sottomodalita_comunicazione <> DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then ShowPopupAt(AppContext.AppContext.MainForm, FrontPictureBox.Left + e.X, FrontPictureBox.Top + e.Y)
         End If
     End Sub
     Private Sub PictureMouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs)
@@ -35,7 +35,7 @@ Partial Friend Class DisplayController
                     ' compatible; otherwise message 197 is shown and nothing changes.
                     If Not AllSelectedCompatible() Then
                         Dim messageArgs(-1) As String
-                        MessageBoxHelper.ShowMessage(gLW5RSrSGkRMrniuSOLR.AppContext.MainForm, gLW5RSrSGkRMrniuSOLR.AppContext.LanguageId, gLW5RSrSGkRMrniuSOLR.AppContext.MessageCatalog, MelriZaCommonModule.OperatorName, MsgBoxStyle.Exclamation, 197, messageArgs)
+                        MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.MessageCatalog, MelriZaCommonModule.OperatorName, MsgBoxStyle.Exclamation, 197, messageArgs)
                         Exit Sub
                     End If
             End Select
@@ -44,7 +44,7 @@ Partial Friend Class DisplayController
         ' Clearing this flag ends placement mode, so later clicks and pointer moves no longer
         ' reach ShowPopupAt or MoveMarker.
         CalibrationTools.IsLocked = False
-        gLW5RSrSGkRMrniuSOLR.AppContext.ResetInteraction()
+        AppContext.AppContext.ResetInteraction()
         snappedX = CalibrationTools.SnapToNearestEightMultiple(x + 0)
         snappedY = CalibrationTools.SnapToNearestEightValue(y + 0)
         Select Case CalibrationTools.FlagBits

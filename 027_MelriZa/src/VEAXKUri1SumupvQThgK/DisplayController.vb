@@ -615,13 +615,13 @@ Partial Friend Class DisplayController
                     Case 1
                     Case 2
                         If qIvtJsrW8v5l3pMirm7C.FormController.ShowForm(FormIndex) Then
-                            gLW5RSrSGkRMrniuSOLR.AppContext.PropertyController.ridefinisci_properties_da_controdamodificare(FormIndex, keepControls)
+                            AppContext.AppContext.PropertyController.ridefinisci_properties_da_controdamodificare(FormIndex, keepControls)
                         End If
                     Case 3
                         ' With AndAlso, ShowForm is not called at all when either earlier test
                         ' fails.
                         If MelriZaCommonModule.IsFormPending AndAlso changed AndAlso qIvtJsrW8v5l3pMirm7C.FormController.ShowForm(FormIndex) Then
-                            gLW5RSrSGkRMrniuSOLR.AppContext.PropertyController.ridefinisci_properties_da_controdamodificare(FormIndex, keepControls)
+                            AppContext.AppContext.PropertyController.ridefinisci_properties_da_controdamodificare(FormIndex, keepControls)
                         End If
                 End Select
             End If

@@ -203,7 +203,7 @@ Namespace VEAXKUri1SumupvQThgK
             Catch ex As Exception
                 SuperDebugPrint(ex.Message)
                 Dim messageArgs() As String = {bitList}
-                ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.GetMessage("MsgBox", "MSG" & Format$(160, "#0"), messageArgs))
+                ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(160, "#0"), messageArgs))
                 GoTo RestoreUpdater
             End Try
 

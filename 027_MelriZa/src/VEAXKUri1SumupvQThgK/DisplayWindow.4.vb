@@ -344,15 +344,15 @@ Partial Friend Class DisplayController
         Dim currentColor As Color
         ' With no readable colour on the selection, no dialog is shown.
         If Not TryReadSelectedColor(currentColor) Then Return
-        Dim picker As New ECTColorPicker.Cp(AppContext.AppContext.MenuDataSet, MelriZaCommonModule.OperatorName, 200) With {
+        Dim picker As New ECTColorPicker.Cp(AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, 200) With {
             .StartPosition = FormStartPosition.CenterScreen,
-            .HeaderText = CalneZa.EvneZa.GetMenuItem(AppContext.AppContext.MenuDataSet, "frmColorPicker", MelriZaCommonModule.OperatorName, "WINNAME", "", Nothing, False),
+            .HeaderText = CalneZa.EvneZa.GetMenuItem(AppContext.AppContext.LanguageData, "frmColorPicker", MelriZaCommonModule.OperatorName, "WINNAME", "", Nothing, False),
             .DialogLabel = "",
             .RGB = currentColor}
         ' The handler is removed as soon as ShowDialog returns, so only previews made during this
         ' dialog reach the selection.
         AddHandler picker.ColorPickerChanged, AddressOf OnColorPicked
-        picker.ShowDialog(AppAccessors.AppGateway.Forms.frmMDI)
+        picker.ShowDialog(My.Forms.frmMDI)
         RemoveHandler picker.ColorPickerChanged, AddressOf OnColorPicked
         If picker.DialogResult = DialogResult.OK Then
             ApplyColorToSelected(picker.RGB)

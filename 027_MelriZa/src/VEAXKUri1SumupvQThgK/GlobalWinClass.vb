@@ -269,7 +269,7 @@ Partial Friend Class DisplayController
                         Dim args(1) As String
                         args(0) = CalneZa.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMinimum_ING_scaled, ctrl.DtbFormat)
                         args(1) = CalneZa.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMaximum_ING_scaled, ctrl.DtbFormat)
-                        ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(70, "#0"), args))
+                        ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(70, "#0"), args))
                     End If
                     Return False
                 End If
@@ -305,7 +305,7 @@ Partial Friend Class DisplayController
                 If showMessages Then
                     Dim args(0) As String
                     args(0) = input
-                    ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(160, "#0"), args))
+                    ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(160, "#0"), args))
                 End If
                 Return False
             End If
@@ -316,7 +316,7 @@ Partial Friend Class DisplayController
                     If showMessages Then
                         Dim args(0) As String
                         args(0) = input
-                        ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(160, "#0"), args))
+                        ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(160, "#0"), args))
                     End If
                     Return False
                 End If
@@ -329,7 +329,7 @@ Partial Friend Class DisplayController
                 If showMessages Then
                     Dim args(0) As String
                     args(0) = input
-                    ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(160, "#0"), args))
+                    ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(160, "#0"), args))
                 End If
                 Return False
             End If
@@ -345,7 +345,7 @@ Partial Friend Class DisplayController
                 If showMessages Then
                     Dim args(0) As String
                     args(0) = input
-                    ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(160, "#0"), args))
+                    ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(160, "#0"), args))
                 End If
                 Return False
             End If
@@ -356,7 +356,7 @@ Partial Friend Class DisplayController
                     If showMessages Then
                         Dim args(0) As String
                         args(0) = input
-                        ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(160, "#0"), args))
+                        ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(160, "#0"), args))
                     End If
                     Return False
                 End If
@@ -367,7 +367,7 @@ Partial Friend Class DisplayController
                 If showMessages Then
                     Dim args(0) As String
                     args(0) = input
-                    ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(160, "#0"), args))
+                    ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(160, "#0"), args))
                 End If
                 Return False
             End If
@@ -376,7 +376,7 @@ Partial Friend Class DisplayController
             ' The bytes are swapped only when the variable has a base name and its device entry is
             ' marked LSBMSB.
             If ctrl.DbMisBasePuro_get <> "" Then
-                If (gLW5RSrSGkRMrniuSOLR.AppContext.o0hrSL7E6iM(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get).LSBMSB) Then
+                If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get).LSBMSB) Then
                     hexDigits = SwapHexBytes(hexDigits)
                 End If
             End If
@@ -397,7 +397,7 @@ Partial Friend Class DisplayController
                 If showMessages Then
                     Dim args(0) As String
                     args(0) = input
-                    ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(160, "#0"), args))
+                    ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(160, "#0"), args))
                 End If
                 Return False
             End If
@@ -406,7 +406,7 @@ Partial Friend Class DisplayController
             Dim hexDigits As String = converted
 
             If ctrl.DbMisBasePuro_get <> "" Then
-                If (gLW5RSrSGkRMrniuSOLR.AppContext.o0hrSL7E6iM(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get).LSBMSB) Then
+                If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get).LSBMSB) Then
                     hexDigits = SwapHexBytes(hexDigits)
                 End If
             End If
@@ -430,7 +430,7 @@ Partial Friend Class DisplayController
             If Len(hexDigits) < hexLength Then hexDigits = hexDigits.PadRight(hexLength, "0"c)
 
             If ctrl.DbMisBasePuro_get <> "" Then
-                If (gLW5RSrSGkRMrniuSOLR.AppContext.o0hrSL7E6iM(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get).LSBMSB) Then
+                If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get).LSBMSB) Then
                     hexDigits = SwapHexBytes(hexDigits)
                 End If
             End If
@@ -455,7 +455,7 @@ Partial Friend Class DisplayController
 
                         Dim args(0) As String
                         args(0) = input
-                        ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(160, "#0"), args))
+                        ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(160, "#0"), args))
                     End If
                     Return False
                 End If
@@ -475,7 +475,7 @@ Partial Friend Class DisplayController
                     If showMessages Then
                         Dim args(0) As String
                         args(0) = input
-                        ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(160, "#0"), args))
+                        ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(160, "#0"), args))
                     End If
                     Return False
                 Else
@@ -492,7 +492,7 @@ Partial Friend Class DisplayController
             If showMessages Then
                 Dim args(0) As String
                 args(0) = input
-                ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(160, "#0"), args))
+                ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(160, "#0"), args))
             End If
             Return False
         End If
@@ -517,7 +517,7 @@ Partial Friend Class DisplayController
                                 Dim args(1) As String
                                 args(0) = CalneZa.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMinimum_ING_scaled, ctrl.DtbFormat)
                                 args(1) = CalneZa.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMaximum_ING_scaled, ctrl.DtbFormat)
-                                ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(70, "#0"), args))
+                                ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(70, "#0"), args))
                             End If
                             Return False
                         End If
@@ -544,7 +544,7 @@ Partial Friend Class DisplayController
                                     Dim args(1) As String
                                     args(0) = CalneZa.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMinimum_ING_scaled, ctrl.DtbFormat)
                                     args(1) = CalneZa.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMaximum_ING_scaled, ctrl.DtbFormat)
-                                    ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(70, "#0"), args))
+                                    ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(70, "#0"), args))
                                 End If
                                 Return False
                             End If

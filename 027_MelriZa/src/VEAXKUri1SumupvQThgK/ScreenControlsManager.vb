@@ -132,7 +132,7 @@ Partial Friend Class DisplayController
         dumpControl = GetMemoryDump(ctrl.MyKeyInCollection, found)
         ' Row and header height scale with the screen font against 96. For example, at 120 the
         ' height is 19 × 1.25 = 23.75, stored as 24.
-        Dim headerSize As Integer = 19 * (FontModule.GetScreenFontSize(AppGateway.Forms.frmMDI) / 96)
+        Dim headerSize As Integer = 19 * (FontModule.GetScreenFontSize(My.Forms.frmMDI) / 96)
 
         Dim indirizzo As ULong = ctrl.VarAddressAndSize.VarSource.FullAddressProperty(VarAddressAndSize.AddressType.Memory).ReadOnlyAddressValue
         Dim dumpGrid As CalneZa.DBDataGridView = dumpControl.MyDump

@@ -234,7 +234,7 @@ Partial Friend Class DisplayController
         outsidecontrolsimagelabel.Image = My.Resources.outside
         outsidecontrolsimagelabel.AutoSize = True
         outsidecontrolsimagelabel.Visible = False
-        outsidecontrolsimagelabel.ToolTipText = AppContext.AppContext.Translate("ToolTip", "SOMECONTROLSAREOUTSIDEBOUNDARIES", Nothing)
+        outsidecontrolsimagelabel.ToolTipText = AppContext.AppContext.LoadPhrase("ToolTip", "SOMECONTROLSAREOUTSIDEBOUNDARIES", Nothing)
 
         CType(ContentPanel.Controls("info"), StatusStrip).Items.Add(outsidecontrolsimagelabel)
 
@@ -244,7 +244,7 @@ Partial Friend Class DisplayController
         stackedcontrolsimagelabel.Image = My.Resources.layers
         stackedcontrolsimagelabel.AutoSize = True
         stackedcontrolsimagelabel.Visible = False
-        stackedcontrolsimagelabel.ToolTipText = AppContext.AppContext.Translate("ToolTip", "SOMECONTROLSARESTACKED", Nothing)
+        stackedcontrolsimagelabel.ToolTipText = AppContext.AppContext.LoadPhrase("ToolTip", "SOMECONTROLSARESTACKED", Nothing)
 
         CType(ContentPanel.Controls("info"), StatusStrip).Items.Add(stackedcontrolsimagelabel)
 
@@ -254,7 +254,7 @@ Partial Friend Class DisplayController
         DynamicChangelabel.Image = My.Resources.dynamicchange16
         DynamicChangelabel.AutoSize = True
         DynamicChangelabel.Visible = False
-        DynamicChangelabel.ToolTipText = AppContext.AppContext.Translate("ToolTip", "DYNAMICCHANGEISENABLED", Nothing)
+        DynamicChangelabel.ToolTipText = AppContext.AppContext.LoadPhrase("ToolTip", "DYNAMICCHANGEISENABLED", Nothing)
 
         AddHandler DynamicChangelabel.Click, AddressOf OnDynamicChangeClick
 
@@ -280,7 +280,7 @@ Partial Friend Class DisplayController
         Dim ConnectionRateLbl As New ToolStripDropDownButton
 
         ConnectionRateLbl.Name = "SMOOTHINGLEVEL"
-        ConnectionRateLbl.Text = Trim(AppContext.AppContext.Translate("StatusBar_frmWinEditor", "SMOOTHINGLEVEL", Nothing)) & ": " & MelriZaCommonModule.FormStates(MFC_WINDOW_OBJECT_KEY).SmoothingLevel.ToString
+        ConnectionRateLbl.Text = Trim(AppContext.AppContext.LoadPhrase("StatusBar_frmWinEditor", "SMOOTHINGLEVEL", Nothing)) & ": " & MelriZaCommonModule.FormStates(MFC_WINDOW_OBJECT_KEY).SmoothingLevel.ToString
 
         For i = 0 To 10
             ' Item text must stay a plain integer, because the click handler converts the text
@@ -305,7 +305,7 @@ Partial Friend Class DisplayController
         CalibrationTools.SetSmoothingLevel(MFC_WINDOW_OBJECT_KEY, CType(sLevel, Integer))
         ' The label shows the level stored in FormStates after SetSmoothingLevel, not the clicked
         ' text.
-        CType(ContentPanel.Controls("info"), StatusStrip).Items.Item("SMOOTHINGLEVEL").Text = Trim(AppContext.AppContext.Translate("StatusBar_frmWinEditor", "SMOOTHINGLEVEL", Nothing)) & ": " & MelriZaCommonModule.FormStates(MFC_WINDOW_OBJECT_KEY).SmoothingLevel.ToString
+        CType(ContentPanel.Controls("info"), StatusStrip).Items.Item("SMOOTHINGLEVEL").Text = Trim(AppContext.AppContext.LoadPhrase("StatusBar_frmWinEditor", "SMOOTHINGLEVEL", Nothing)) & ": " & MelriZaCommonModule.FormStates(MFC_WINDOW_OBJECT_KEY).SmoothingLevel.ToString
     End Sub
 
 

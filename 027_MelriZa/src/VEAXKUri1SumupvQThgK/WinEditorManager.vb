@@ -117,7 +117,7 @@ Partial Friend Class DisplayController
         'gestione voce di menu freezed 
         If MelriZaCommonModule.FormStates(editorwin_index).Frozen = True Then
             ContentPanel.ContextMS.Items("WINEDITOR_POPUP_PROPERTIES").Enabled = False
-            ContentPanel.ContextMS.Items("WINEDITOR_POPUP_PROPERTIES").Text = AppContext.AppContext.GetWord("frmWinEditor", "WINEDITOR_POPUP_PROPERTIES", Nothing)
+            ContentPanel.ContextMS.Items("WINEDITOR_POPUP_PROPERTIES").Text = AppContext.AppContext.LoadPhrase("frmWinEditor", "WINEDITOR_POPUP_PROPERTIES", Nothing)
             ContentPanel.ContextMS.Items("WINEDITOR_POPUP_RGBCOLOR").Visible = False
             ContentPanel.ContextMS.Items("WINEDITOR_POPUP_RGBCOLOR").Enabled = False
         End If
@@ -413,14 +413,14 @@ Partial Friend Class DisplayController
                         If (IsAnySelectedOfType(Ctrl_Type.VARIABLE_AND_TEXT_DISPLAY) Or IsAnySelectedOfType(Ctrl_Type.VARIABLE_NUMERIC_DISPLAY)) And IsAnySelectedOfType(Ctrl_Type.DIMMI) = True Then
                             'abilito errore su una delle due properties
                             ContentPanel.ContextMS.Items("WINEDITOR_POPUP_PROPERTIES").Enabled = False
-                            ContentPanel.ContextMS.Items("WINEDITOR_POPUP_PROPERTIES").Text = AppContext.AppContext.GetWord("frmWinEditor", "WINEDITOR_POPUP_PROPERTIES", Nothing) & " " & AppContext.AppContext.GetWord("frmWinEditor", "WINEDITOR_POPUP_PROPERTIES_INCOMPATIBLE_CONTROLS", Nothing)
+                            ContentPanel.ContextMS.Items("WINEDITOR_POPUP_PROPERTIES").Text = AppContext.AppContext.LoadPhrase("frmWinEditor", "WINEDITOR_POPUP_PROPERTIES", Nothing) & " " & AppContext.AppContext.LoadPhrase("frmWinEditor", "WINEDITOR_POPUP_PROPERTIES_INCOMPATIBLE_CONTROLS", Nothing)
                         Else
                             ContentPanel.ContextMS.Items("WINEDITOR_POPUP_PROPERTIES").Enabled = True
-                            ContentPanel.ContextMS.Items("WINEDITOR_POPUP_PROPERTIES").Text = AppContext.AppContext.GetWord("frmWinEditor", "WINEDITOR_POPUP_PROPERTIES", Nothing)
+                            ContentPanel.ContextMS.Items("WINEDITOR_POPUP_PROPERTIES").Text = AppContext.AppContext.LoadPhrase("frmWinEditor", "WINEDITOR_POPUP_PROPERTIES", Nothing)
                         End If
                     Else
                         ContentPanel.ContextMS.Items("WINEDITOR_POPUP_PROPERTIES").Enabled = False
-                        ContentPanel.ContextMS.Items("WINEDITOR_POPUP_PROPERTIES").Text = AppContext.AppContext.GetWord("frmWinEditor", "WINEDITOR_POPUP_PROPERTIES", Nothing)
+                        ContentPanel.ContextMS.Items("WINEDITOR_POPUP_PROPERTIES").Text = AppContext.AppContext.LoadPhrase("frmWinEditor", "WINEDITOR_POPUP_PROPERTIES", Nothing)
                     End If
                 Else
                     CType(ContentPanel.ContextMS.Items("WINEDITOR_POPUP_SELECT"), ToolStripMenuItem).DropDownItems("WINEDITOR_POPUP_SELECTALL").Enabled = True
@@ -442,10 +442,10 @@ Partial Friend Class DisplayController
                     If (IsAnySelectedOfType(Ctrl_Type.VARIABLE_AND_TEXT_DISPLAY) Or IsAnySelectedOfType(Ctrl_Type.VARIABLE_NUMERIC_DISPLAY)) And IsAnySelectedOfType(Ctrl_Type.DIMMI) = True Then
                         'abilito errore su una delle due properties
                         ContentPanel.ContextMS.Items("WINEDITOR_POPUP_PROPERTIES").Enabled = False
-                        ContentPanel.ContextMS.Items("WINEDITOR_POPUP_PROPERTIES").Text = AppContext.AppContext.GetWord("frmWinEditor", "WINEDITOR_POPUP_PROPERTIES", Nothing) & " " & AppContext.AppContext.GetWord("frmWinEditor", "WINEDITOR_POPUP_PROPERTIES_INCOMPATIBLE_CONTROLS", Nothing)
+                        ContentPanel.ContextMS.Items("WINEDITOR_POPUP_PROPERTIES").Text = AppContext.AppContext.LoadPhrase("frmWinEditor", "WINEDITOR_POPUP_PROPERTIES", Nothing) & " " & AppContext.AppContext.LoadPhrase("frmWinEditor", "WINEDITOR_POPUP_PROPERTIES_INCOMPATIBLE_CONTROLS", Nothing)
                     Else
                         ContentPanel.ContextMS.Items("WINEDITOR_POPUP_PROPERTIES").Enabled = True
-                        ContentPanel.ContextMS.Items("WINEDITOR_POPUP_PROPERTIES").Text = AppContext.AppContext.GetWord("frmWinEditor", "WINEDITOR_POPUP_PROPERTIES", Nothing)
+                        ContentPanel.ContextMS.Items("WINEDITOR_POPUP_PROPERTIES").Text = AppContext.AppContext.LoadPhrase("frmWinEditor", "WINEDITOR_POPUP_PROPERTIES", Nothing)
                     End If
 
                     If ChooseColor() = True Then
@@ -571,7 +571,7 @@ Partial Friend Class DisplayController
                                 CType(ContentPanel.ContextMS.Items("WINEDITOR_POPUP_SELECT"), ToolStripMenuItem).DropDownItems("WINEDITOR_POPUP_SELECTALL").Visible = False
                                 ContentPanel.ContextMS.Items("WINEDITOR_POPUP_RESIZEWINDOW").Visible = False
                                 'solo in modalita tuning accesso da manual setpoint
-                                ContentPanel.ContextMS.Items("WINEDITOR_POPUP_LOGENABLE").Text = AppContext.AppContext.GetWord("frmWinEditor", "WINEDITOR_POPUP_INSTANTLOGENABLE", Nothing)
+                                ContentPanel.ContextMS.Items("WINEDITOR_POPUP_LOGENABLE").Text = AppContext.AppContext.LoadPhrase("frmWinEditor", "WINEDITOR_POPUP_INSTANTLOGENABLE", Nothing)
                                 ContentPanel.ContextMS.Items("WINEDITOR_POPUP_SAMPLINGHANDLING").Visible = (Not ApplicationRuntime.PollingModule.UseAsyncReads) And s_sampling_enabled
                                 ' Value lists offer only the sampling handling entry, never the
                                 ' value-list sampling entry.
@@ -596,7 +596,7 @@ Partial Friend Class DisplayController
                                 CType(ContentPanel.ContextMS.Items("WINEDITOR_POPUP_SELECT"), ToolStripMenuItem).DropDownItems("WINEDITOR_POPUP_SELECTALL").Visible = False
                                 ContentPanel.ContextMS.Items("WINEDITOR_POPUP_RESIZEWINDOW").Visible = False
                                 'solo in modalita tuning accesso da manual setpoint
-                                ContentPanel.ContextMS.Items("WINEDITOR_POPUP_LOGENABLE").Text = AppContext.AppContext.GetWord("frmWinEditor", "WINEDITOR_POPUP_INSTANTLOGENABLE", Nothing)
+                                ContentPanel.ContextMS.Items("WINEDITOR_POPUP_LOGENABLE").Text = AppContext.AppContext.LoadPhrase("frmWinEditor", "WINEDITOR_POPUP_INSTANTLOGENABLE", Nothing)
                                 ContentPanel.ContextMS.Items("WINEDITOR_POPUP_SAMPLINGHANDLING").Visible = (Not ApplicationRuntime.PollingModule.UseAsyncReads) And s_sampling_enabled
                                 ContentPanel.ContextMS.Items("WINEDITOR_POPUP_SAMPLINGVALUELIST").Visible = False
                                 Exit For

@@ -201,7 +201,7 @@ Namespace VEAXKUri1SumupvQThgK
                         ' dialog is open, then put back to its previous value.
                         Dim OLD_SKIP_OPERATORLEVEL_MACRO_BoolVal = AppContext.AppContext.SKIP_OPERATORLEVEL_MACRO_BoolVal
                         AppContext.AppContext.SKIP_OPERATORLEVEL_MACRO_BoolVal = True
-                        Result = FRM.ShowDialog(AppGateway.Forms.frmMDI)
+                        Result = FRM.ShowDialog(My.Forms.frmMDI)
                         AppContext.AppContext.SKIP_OPERATORLEVEL_MACRO_BoolVal = OLD_SKIP_OPERATORLEVEL_MACRO_BoolVal
                         If Result = Windows.Forms.DialogResult.OK Then
                             descriptorName = FRM.DescriptorName

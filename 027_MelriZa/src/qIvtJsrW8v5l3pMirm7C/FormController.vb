@@ -100,29 +100,29 @@ Friend Module FormController
         WuHclxrwps53ID5blxbR.ActiveWindowProvider.SelectWindow(gs_index)
         MelriZaCommonModule.ItemControllers(gs_index).ShowMoveHandle(False)
         MelriZaCommonModule.IsFormPending = True
-        gLW5RSrSGkRMrniuSOLR.AppContext.PropertyController = New frmProperties
+        AppContext.AppContext.PropertyController = New frmProperties
         If MelriZaCommonModule.HasSavedLocation Then
-            CType(gLW5RSrSGkRMrniuSOLR.AppContext.PropertyController, Form).Location = MelriZaCommonModule.SavedFormLocation
-            CType(gLW5RSrSGkRMrniuSOLR.AppContext.PropertyController, Form).Size = MelriZaCommonModule.SavedFormSize
-            CType(gLW5RSrSGkRMrniuSOLR.AppContext.PropertyController, Control).Left = MelriZaCommonModule.SavedFormLocation.X
-            CType(gLW5RSrSGkRMrniuSOLR.AppContext.PropertyController, Control).Top = MelriZaCommonModule.SavedFormLocation.Y
+            CType(AppContext.AppContext.PropertyController, Form).Location = MelriZaCommonModule.SavedFormLocation
+            CType(AppContext.AppContext.PropertyController, Form).Size = MelriZaCommonModule.SavedFormSize
+            CType(AppContext.AppContext.PropertyController, Control).Left = MelriZaCommonModule.SavedFormLocation.X
+            CType(AppContext.AppContext.PropertyController, Control).Top = MelriZaCommonModule.SavedFormLocation.Y
         End If
         MelriZaCommonModule.SelectedDisplayIndex = gs_index
         ' IsPositioning is True only while Show runs.
         MelriZaCommonModule.IsPositioning = True
-        CType(gLW5RSrSGkRMrniuSOLR.AppContext.PropertyController, Control).Show()
+        CType(AppContext.AppContext.PropertyController, Control).Show()
         MelriZaCommonModule.IsPositioning = False
         ' Placement is applied again after Show because, unless StartPosition is Manual, showing a
         ' form can replace a Location set before it.
         If MelriZaCommonModule.HasSavedLocation Then
-            CType(gLW5RSrSGkRMrniuSOLR.AppContext.PropertyController, Form).Location = MelriZaCommonModule.SavedFormLocation
-            CType(gLW5RSrSGkRMrniuSOLR.AppContext.PropertyController, Form).Size = MelriZaCommonModule.SavedFormSize
-            CType(gLW5RSrSGkRMrniuSOLR.AppContext.PropertyController, Control).Left = MelriZaCommonModule.SavedFormLocation.X
-            CType(gLW5RSrSGkRMrniuSOLR.AppContext.PropertyController, Control).Top = MelriZaCommonModule.SavedFormLocation.Y
+            CType(AppContext.AppContext.PropertyController, Form).Location = MelriZaCommonModule.SavedFormLocation
+            CType(AppContext.AppContext.PropertyController, Form).Size = MelriZaCommonModule.SavedFormSize
+            CType(AppContext.AppContext.PropertyController, Control).Left = MelriZaCommonModule.SavedFormLocation.X
+            CType(AppContext.AppContext.PropertyController, Control).Top = MelriZaCommonModule.SavedFormLocation.Y
         End If
-        gLW5RSrSGkRMrniuSOLR.AppContext.PropertyController.RisistemaColonne()
-        gLW5RSrSGkRMrniuSOLR.AppContext.PropertyController.ResetVariabili()
-        gLW5RSrSGkRMrniuSOLR.AppContext.PropertyController.AbilitaTimer()
+        AppContext.AppContext.PropertyController.RisistemaColonne()
+        AppContext.AppContext.PropertyController.ResetVariabili()
+        AppContext.AppContext.PropertyController.AbilitaTimer()
         App.DeviceStatus.CalibrationTools.NotifyLoadedDevices()
 
         ShowForm = True
@@ -136,13 +136,13 @@ Friend Module FormController
     Public Sub HideForm(ByVal b As Boolean)
         If MelriZaCommonModule.IsFormPending = True Then
             MelriZaCommonModule.IsFormPending = False
-            If Not gLW5RSrSGkRMrniuSOLR.AppContext.PropertyController Is Nothing Then
+            If Not AppContext.AppContext.PropertyController Is Nothing Then
                 MelriZaCommonModule.HasSavedLocation = True
-                MelriZaCommonModule.SavedFormLocation = CType(gLW5RSrSGkRMrniuSOLR.AppContext.PropertyController, Form).Location
-                MelriZaCommonModule.SavedFormSize = CType(gLW5RSrSGkRMrniuSOLR.AppContext.PropertyController, Form).Size
-                CType(gLW5RSrSGkRMrniuSOLR.AppContext.PropertyController, Control).Visible = False
-                gLW5RSrSGkRMrniuSOLR.AppContext.PropertyController.Pialla()
-                gLW5RSrSGkRMrniuSOLR.AppContext.PropertyController.DisabilitaTimer()
+                MelriZaCommonModule.SavedFormLocation = CType(AppContext.AppContext.PropertyController, Form).Location
+                MelriZaCommonModule.SavedFormSize = CType(AppContext.AppContext.PropertyController, Form).Size
+                CType(AppContext.AppContext.PropertyController, Control).Visible = False
+                AppContext.AppContext.PropertyController.Pialla()
+                AppContext.AppContext.PropertyController.DisabilitaTimer()
             End If
         End If
         App.DeviceStatus.CalibrationTools.RefreshUpdatableState()

@@ -41,7 +41,7 @@ Partial Module CalibrationTools
                                     ' report and two blank spacer lines only when setCurrentDtb
                                     ' returns True.
                                     ReDim Preserve ExcludedTitles(UBound(ExcludedTitles) + 1)
-                                    ExcludedTitles(UBound(ExcludedTitles)) = AppContext.AppContext.GetTranslation("frmInfoECU", "DEVICENAME", Nothing) & " " & nomeFile
+                                    ExcludedTitles(UBound(ExcludedTitles)) = AppContext.AppContext.LoadPhrase("frmInfoECU", "DEVICENAME", Nothing) & " " & nomeFile
                                     If MelriZaCommonModule.FormStates(k.windowindex).setCurrentDtb(AppContext.AppContext.CurrentDtb, AppContext.AppContext.NoDb, devicename, AppContext.AppContext.DeviceCatalog) = True Then
                                         Dim misbasepuro As String = ""
                                         Dim DeviceIsEncrypted As Boolean = False
@@ -53,7 +53,7 @@ Partial Module CalibrationTools
                                         ReDim Preserve ExcludedTitles(UBound(ExcludedTitles) + 1)
                                         ' Rows(0) expects TabCan to hold at least one row, or this
                                         ' throws.
-                                        ExcludedTitles(UBound(ExcludedTitles)) = AppContext.AppContext.GetTranslation("frmInfoECU", "DESCRIPTION", Nothing) & " " & MelriZaCommonModule.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("TabCan").Rows(0).Item("Descrizione")
+                                        ExcludedTitles(UBound(ExcludedTitles)) = AppContext.AppContext.LoadPhrase("frmInfoECU", "DESCRIPTION", Nothing) & " " & MelriZaCommonModule.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("TabCan").Rows(0).Item("Descrizione")
                                         Dim TabCh As DataTable = MelriZaCommonModule.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels")
                                         ' Keep this call before the DeviceInformation table is
                                         ' read from the same dataset.

@@ -123,14 +123,14 @@ Partial Module CalibrationTools
         End If
         ChannelDb = ctrlWin.DbMisCompleto_get
 
-        If Not System.IO.File.Exists(gLW5RSrSGkRMrniuSOLR.AppContext.DeviceCatalog.CleanMultiDeviceSuffix(ChannelDb)) Then
+        If Not System.IO.File.Exists(AppContext.AppContext.DeviceCatalog.CleanMultiDeviceSuffix(ChannelDb)) Then
             'se non esiste non di possiamo fare nulla
             Exit Sub
         End If
 
-        Dim ForceSelectSourceIfAlreadyOpened As Integer = gLW5RSrSGkRMrniuSOLR.AppContext.ForceSelectSource
+        Dim ForceSelectSourceIfAlreadyOpened As Integer = AppContext.AppContext.ForceSelectSource
         ' The channel settings are reloaded only when setCurrentDtb returns True.
-        If FormStates(ctrlWin.windowindex).setCurrentDtb(gLW5RSrSGkRMrniuSOLR.AppContext.CurrentDatabase, ForceSelectSourceIfAlreadyOpened, ChannelDb, gLW5RSrSGkRMrniuSOLR.AppContext.DeviceCatalog) Then
+        If FormStates(ctrlWin.windowindex).setCurrentDtb(AppContext.AppContext.CurrentDatabase, ForceSelectSourceIfAlreadyOpened, ChannelDb, AppContext.AppContext.DeviceCatalog) Then
 
             'se sono qui il DB del canale è cambiato, devo lo cambiare solo se non sono 
             'in un grafico o se sono in edit rete, perchè se è fisso va bene e se voglio modificare le proprietà lo devo inhibire
@@ -140,9 +140,9 @@ Partial Module CalibrationTools
 
             ' With no device connection the ID stays -1, ZeroBaseAndNOTZeroBased stays False and
             ' the lookup goes by table address.
-            If (gLW5RSrSGkRMrniuSOLR.AppContext.DeviceConnections.Count > 0) Then
+            If (AppContext.AppContext.Devices.Count > 0) Then
                 globalDeviceId = ctrlWin.DbMisBasePuro_get
-                ZeroBaseAndNOTZeroBased = gLW5RSrSGkRMrniuSOLR.AppContext.DeviceConnections(0).ECTCommObj.DevIDVAR(globalDeviceId).ElfOriented
+                ZeroBaseAndNOTZeroBased = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(globalDeviceId).ElfOriented
             End If
 
 
@@ -162,7 +162,7 @@ Partial Module CalibrationTools
                     Case Costanti.CST_CTRL_TEXT, Costanti.CST_CTRL_2STATE_CHECKBOX, Costanti.CST_CTRL_2STATEC
                         TabellaDesc = "Channels"
                         Dim dtbchans As DataTable = .Dataset.Tables(TabellaDesc)
-                        Dim DtbViewChans As DataView = FormStates(ctrlWin.windowindex).CurrentChannelBaseView(gLW5RSrSGkRMrniuSOLR.AppContext.DeviceConnections(0).ECTCommObj.DevIDVAR(globalDeviceId).ElfOriented)
+                        Dim DtbViewChans As DataView = FormStates(ctrlWin.windowindex).CurrentChannelBaseView(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(globalDeviceId).ElfOriented)
                         Dim fnd As DataRowView()
                         ' On ElfOriented devices the row is matched by FactoryName. Two-state
                         ' checkboxes take rows with an odd Type and the other controls rows with
@@ -287,7 +287,7 @@ Partial Module CalibrationTools
                                 ' through the current custom scaling, using the device's filtered
                                 ' byte count and the signedness of the conversion type.
                                 If ctrlWin.tipo = Costanti.CST_CTRL_2STATEC Then
-                                    Dim NumeroByteFiltatoPerVarPotenziometro As Integer = gLW5RSrSGkRMrniuSOLR.AppContext.DeviceConnections(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(ctrlWin, gLW5RSrSGkRMrniuSOLR.AppContext.DeviceConnections(0).ECTCommObj.DevIDVAR(globalDeviceId).ElfOriented)
+                                    Dim NumeroByteFiltatoPerVarPotenziometro As Integer = AppContext.AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(ctrlWin, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(globalDeviceId).ElfOriented)
                                     ModificheStatoControllo = ModificheStatoControllo Or SetULongIfChanged(ctrlWin.PotLimMinCustom_NOT_scaled, ctrlWin.CustomScaling.Ingtobin_X(ctrlWin.DtbLimMinimum_ING_scaled, NumeroByteFiltatoPerVarPotenziometro, IsSigned(ctrlWin.CustomConversionANDType)))
                                     ModificheStatoControllo = ModificheStatoControllo Or SetULongIfChanged(ctrlWin.PotLimMaxCustom_NOT_scaled, ctrlWin.CustomScaling.Ingtobin_X(ctrlWin.DtbLimMaximum_ING_scaled, NumeroByteFiltatoPerVarPotenziometro, IsSigned(ctrlWin.CustomConversionANDType)))
                                     ModificheStatoControllo = ModificheStatoControllo Or SetShortIfChanged(ctrlWin.CustomPotSpedDefaultSeDisab, ctrlWin.DtbPotSpedDefaultSeDisab)
@@ -610,7 +610,7 @@ Partial Module CalibrationTools
         IsLocked = False
         IsRunning = False
 
-        gLW5RSrSGkRMrniuSOLR.AppContext.GetListaVariabiliRicampiona()
+        AppContext.AppContext.GetListaVariabiliRicampiona()
     End Sub
 
 

@@ -486,7 +486,7 @@ Partial Module CalibrationTools
 					MelriZaCommonModule.RetryCount = indexVariableCalibrationDetails
 
 					' visualizza i device desiderati
-					AppAccessors.AppGateway.Forms.frmDeviceChannel.ShowDialog(AppAccessors.AppGateway.Forms.frmMDI)
+					My.Forms.frmDeviceChannel.ShowDialog(My.Forms.frmMDI)
 
 					AppContext.AppContext.FindDevSelectOnlyOpen = previousOnlyOpen
 

@@ -256,12 +256,12 @@ Namespace App.DeviceStatus
         ''' </summary>
         Public Sub UpdateLearnCheckbox()
             If Not MelriZaCommonModule.IsGridVisible Then
-                If MainToolbar.CheckLearn.Visible Then MainToolbar.CheckLearn.Visible = False
+                If AppContext.AppContext.MainForm.CheckLearn.Visible Then AppContext.AppContext.MainForm.CheckLearn.Visible = False
                 Exit Sub
             End If
 
             If CalibrationDeviceName = "" Then
-                If MainToolbar.CheckLearn.Visible Then MainToolbar.CheckLearn.Visible = False
+                If AppContext.AppContext.MainForm.CheckLearn.Visible Then AppContext.AppContext.MainForm.CheckLearn.Visible = False
                 Exit Sub
             End If
 
@@ -285,30 +285,30 @@ Namespace App.DeviceStatus
                             ' Text and image are written only when the text differs, so an
                             ' unchanged state does not reassign the toolbar item. The image always
                             ' changes together with the text.
-                            If MainToolbar.CheckLearn.Text <> tmpText Then
-                                MainToolbar.CheckLearn.Text = tmpText
-                                MainToolbar.CheckLearn.Image = My.Resources.Learn_on
+                            If AppContext.AppContext.MainForm.CheckLearn.Text <> tmpText Then
+                                AppContext.AppContext.MainForm.CheckLearn.Text = tmpText
+                                AppContext.AppContext.MainForm.CheckLearn.Image = My.Resources.Learn_on
 
                                 LogColor = True
                             End If
 
-                            If MainToolbar.CheckLearn.Visible = False Then
-                                MainToolbar.CheckLearn.Visible = True
+                            If AppContext.AppContext.MainForm.CheckLearn.Visible = False Then
+                                AppContext.AppContext.MainForm.CheckLearn.Visible = True
                                 LogColor = True
                             End If
 
                         Case 2
                             Dim tmpText As String = GetTraduzione(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " Off"
 
-                            If MainToolbar.CheckLearn.Text <> tmpText Then
-                                MainToolbar.CheckLearn.Text = tmpText
-                                MainToolbar.CheckLearn.Image = My.Resources.Learn_off
+                            If AppContext.AppContext.MainForm.CheckLearn.Text <> tmpText Then
+                                AppContext.AppContext.MainForm.CheckLearn.Text = tmpText
+                                AppContext.AppContext.MainForm.CheckLearn.Image = My.Resources.Learn_off
 
                                 LogColor = True
                             End If
 
-                            If MainToolbar.CheckLearn.Visible = False Then
-                                MainToolbar.CheckLearn.Visible = True
+                            If AppContext.AppContext.MainForm.CheckLearn.Visible = False Then
+                                AppContext.AppContext.MainForm.CheckLearn.Visible = True
                                 LogColor = True
                             End If
 
@@ -321,15 +321,15 @@ Namespace App.DeviceStatus
 
                                     tmpText = GetTraduzione(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " def.(On)"
 
-                                    If MainToolbar.CheckLearn.Text <> tmpText Then
-                                        MainToolbar.CheckLearn.Text = tmpText
-                                        MainToolbar.CheckLearn.Image = My.Resources.Learn_default
+                                    If AppContext.AppContext.MainForm.CheckLearn.Text <> tmpText Then
+                                        AppContext.AppContext.MainForm.CheckLearn.Text = tmpText
+                                        AppContext.AppContext.MainForm.CheckLearn.Image = My.Resources.Learn_default
 
                                         LogColor = True
                                     End If
 
-                                    If MainToolbar.CheckLearn.Visible = False Then
-                                        MainToolbar.CheckLearn.Visible = True
+                                    If AppContext.AppContext.MainForm.CheckLearn.Visible = False Then
+                                        AppContext.AppContext.MainForm.CheckLearn.Visible = True
                                         LogColor = True
                                     End If
                                 Else
@@ -337,15 +337,15 @@ Namespace App.DeviceStatus
 
                                     tmpText = GetTraduzione(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " def.(Off)"
 
-                                    If MainToolbar.CheckLearn.Text <> tmpText Then
-                                        MainToolbar.CheckLearn.Text = tmpText
-                                        MainToolbar.CheckLearn.Image = My.Resources.Learn_default
+                                    If AppContext.AppContext.MainForm.CheckLearn.Text <> tmpText Then
+                                        AppContext.AppContext.MainForm.CheckLearn.Text = tmpText
+                                        AppContext.AppContext.MainForm.CheckLearn.Image = My.Resources.Learn_default
 
                                         LogColor = True
                                     End If
 
-                                    If MainToolbar.CheckLearn.Visible = False Then
-                                        MainToolbar.CheckLearn.Visible = True
+                                    If AppContext.AppContext.MainForm.CheckLearn.Visible = False Then
+                                        AppContext.AppContext.MainForm.CheckLearn.Visible = True
                                         LogColor = True
                                     End If
                                 End If
@@ -354,34 +354,34 @@ Namespace App.DeviceStatus
                                 ' question marks.
                                 Dim tmpText As String = GetTraduzione(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " def.(???)"
 
-                                If MainToolbar.CheckLearn.Text <> tmpText Then
-                                    MainToolbar.CheckLearn.Text = tmpText
-                                    MainToolbar.CheckLearn.Image = My.Resources.Learn_default
+                                If AppContext.AppContext.MainForm.CheckLearn.Text <> tmpText Then
+                                    AppContext.AppContext.MainForm.CheckLearn.Text = tmpText
+                                    AppContext.AppContext.MainForm.CheckLearn.Image = My.Resources.Learn_default
 
                                     LogColor = True
                                 End If
 
-                                If MainToolbar.CheckLearn.Visible = False Then
-                                    MainToolbar.CheckLearn.Visible = True
+                                If AppContext.AppContext.MainForm.CheckLearn.Visible = False Then
+                                    AppContext.AppContext.MainForm.CheckLearn.Visible = True
                                     LogColor = True
                                 End If
                             End If
 
                         Case Else
-                            If MainToolbar.CheckLearn.Visible Then
-                                MainToolbar.CheckLearn.Visible = False
+                            If AppContext.AppContext.MainForm.CheckLearn.Visible Then
+                                AppContext.AppContext.MainForm.CheckLearn.Visible = False
                                 LogColor = True
                             End If
 
                     End Select
 
                 Else
-                    If MainToolbar.CheckLearn.Visible Then MainToolbar.CheckLearn.Visible = False
+                    If AppContext.AppContext.MainForm.CheckLearn.Visible Then AppContext.AppContext.MainForm.CheckLearn.Visible = False
                     Exit Sub
                 End If
 
             Else
-                If MainToolbar.CheckLearn.Visible Then MainToolbar.CheckLearn.Visible = False
+                If AppContext.AppContext.MainForm.CheckLearn.Visible Then AppContext.AppContext.MainForm.CheckLearn.Visible = False
                 Exit Sub
             End If
 
@@ -392,12 +392,12 @@ Namespace App.DeviceStatus
         ''' </summary>
         Public Sub UpdateEngineCheckbox()
             If Not MelriZaCommonModule.IsGridVisible Then
-                If MainToolbar.Engine.Visible Then MainToolbar.Engine.Visible = False
+                If AppContext.AppContext.MainForm.Engine.Visible Then AppContext.AppContext.MainForm.Engine.Visible = False
                 Exit Sub
             End If
 
             If CalibrationSourceGuid = "" Then
-                If MainToolbar.Engine.Visible Then MainToolbar.Engine.Visible = False
+                If AppContext.AppContext.MainForm.Engine.Visible Then AppContext.AppContext.MainForm.Engine.Visible = False
                 Exit Sub
             End If
 
@@ -414,42 +414,42 @@ Namespace App.DeviceStatus
                         Case 0
                             Dim tmpText As String = GetTraduzione(FrmMDI.Name, "BUTTON_ENGINE", Nothing) & " On"
 
-                            If MainToolbar.Engine.Text <> tmpText Then
-                                MainToolbar.Engine.Text = tmpText
-                                MainToolbar.Engine.Image = My.Resources.Engine_On
+                            If AppContext.AppContext.MainForm.Engine.Text <> tmpText Then
+                                AppContext.AppContext.MainForm.Engine.Text = tmpText
+                                AppContext.AppContext.MainForm.Engine.Image = My.Resources.Engine_On
 
                                 LogColor = True
                             End If
 
-                            If MainToolbar.Engine.Visible = False Then
-                                MainToolbar.Engine.Visible = True
+                            If AppContext.AppContext.MainForm.Engine.Visible = False Then
+                                AppContext.AppContext.MainForm.Engine.Visible = True
                                 LogColor = True
                             End If
 
                         Case 1
                             Dim tmpText As String = GetTraduzione(FrmMDI.Name, "BUTTON_ENGINE", Nothing) & " Off"
 
-                            If MainToolbar.Engine.Text <> tmpText Then
-                                MainToolbar.Engine.Text = tmpText
-                                MainToolbar.Engine.Image = My.Resources.Engine_Off
+                            If AppContext.AppContext.MainForm.Engine.Text <> tmpText Then
+                                AppContext.AppContext.MainForm.Engine.Text = tmpText
+                                AppContext.AppContext.MainForm.Engine.Image = My.Resources.Engine_Off
 
                                 LogColor = True
                             End If
 
-                            If MainToolbar.Engine.Visible = False Then
-                                MainToolbar.Engine.Visible = True
+                            If AppContext.AppContext.MainForm.Engine.Visible = False Then
+                                AppContext.AppContext.MainForm.Engine.Visible = True
                                 LogColor = True
                             End If
                     End Select
                 Else
-                    If MainToolbar.Engine.Visible Then
-                        MainToolbar.Engine.Visible = False
+                    If AppContext.AppContext.MainForm.Engine.Visible Then
+                        AppContext.AppContext.MainForm.Engine.Visible = False
                         LogColor = True
                     End If
                 End If
 
             Else
-                If MainToolbar.Engine.Visible Then MainToolbar.Engine.Visible = False
+                If AppContext.AppContext.MainForm.Engine.Visible Then AppContext.AppContext.MainForm.Engine.Visible = False
                 Exit Sub
             End If
 
