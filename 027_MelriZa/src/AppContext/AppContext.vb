@@ -14,7 +14,7 @@ Module AppContext
     ''' <summary>The device list (DEVICE\*.XML) and the settings database.</summary>
     Public DeviceCatalog As New EvmeLor()
     Public AlterDeviceMode As EvmeLor.AlterDeviceEnum
-    Public Devices() As ECTServerNode
+    Public Devices As List(Of ECTServerNode)
 
     ''' <summary>The menu texts and messages (lang\MelriZa.SDBX).</summary>
     Public LanguageData As New DataSet
