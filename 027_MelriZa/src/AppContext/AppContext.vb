@@ -23,5 +23,48 @@ Module AppContext
     Public Function LoadPhrase(ByVal form As String, ByVal ID As String, ByVal arg() As String) As String
         Return CalneZa.EvneZa.GetMenuItem(LanguageData, form, MelriZaCommonModule.OperatorName, ID, ID, arg)
     End Function
+
+    ''' <summary>The screen's scale against the pages' design (positions are stored divided by it).</summary>
+    Public ScaleX As Double = 1
+    Public ScaleY As Double = 1
+    ''' <summary>The display editor's grid, in pixels.</summary>
+    Public GridStep As Integer = 8
+
+    ''' <summary>Polling of the ECU on; switched off while a write or a scan runs.</summary>
+    Public PollingEnabled As Boolean = True
+    Public FromOffsetUpdaterEnabled As Boolean = True
+    Public IsModalOpen As Boolean
+    Public Frozen As Boolean
+    Public FormLoaded As Boolean
+    Public FormFirstLoaded As Boolean
+    Public FixedScreenVisibile As Boolean
+    Public LockSDI As Boolean
+    Public ActiveMdiChildLocked As Boolean
+    Public OFFLINE As Boolean
+    Public IsHandled As Boolean
+    Public IsWorkerCompleting As Boolean
+    Public PrintState As Boolean
+    Public ChannelDialogMode As Boolean
+    Public BlockChangeParameter As Boolean
+    Public FindDevSelectOnlyOpen As Boolean
+    Public AggiornaOutputMChannel As Boolean
+    Public Show_Error_Connection_Readings As Boolean
+    Public SKIP_OPERATORLEVEL_MACRO_BoolVal As Boolean
+    Public Enable_disable_ControlForColorChangeManagement As Boolean
+    Public testoobby As Boolean
+    Public fZmrxgv2bml As Boolean
+    Public Q8PrxqlCDJL As Boolean
+    Public Chart3DVertical As Boolean
+    Public AxisRight As Boolean
+    Public UseSplitterLayout As Boolean
+    Public PasswordNotOk As Boolean
+    Public ExportDataWindowEnabled As Boolean
+    ''' <summary>Set by the start of MelriZa.exe; the workspace is written only then.</summary>
+    Public RunningFromExe As Boolean
+    Public LastBeepTick As Integer
+    Public LastSuccessfulReadTicks As Integer
+    Public LastActionTicks As Integer
+    ''' <summary>The graphics of the main window, made on its first paint.</summary>
+    Public gGraphic As Graphics
 End Module
 End Namespace

@@ -166,8 +166,8 @@ Namespace ApplicationRuntime
             Dim savePollingEnabled As Boolean
             If MelriZaCommonModule.IsGridVisible = False Then Exit Sub
             '
-            savePollingEnabled = AppContext.AppContext.IsPollingEnabled
-            AppContext.AppContext.IsPollingEnabled = False
+            savePollingEnabled = AppContext.AppContext.PollingEnabled
+            AppContext.AppContext.PollingEnabled = False
 
             WaitForPendingWorker()
             Cursor.Current = Cursors.WaitCursor
@@ -192,7 +192,7 @@ Namespace ApplicationRuntime
             '
             AppContext.AppContext.MainForm.SBL_SAMPLINGRATE.Visible = False
             Cursor.Current = Cursors.Default
-            AppContext.AppContext.IsPollingEnabled = savePollingEnabled
+            AppContext.AppContext.PollingEnabled = savePollingEnabled
         End Sub
 
         ''' <summary>
@@ -1718,8 +1718,8 @@ Namespace ApplicationRuntime
         ''' </summary>
         Public Sub RunPeriodicScan()
             If AppContext.AppContext.IsScanBlocked() Then Exit Sub
-            Dim wasPolling As Boolean = AppContext.AppContext.IsPollingEnabled
-            AppContext.AppContext.IsPollingEnabled = False
+            Dim wasPolling As Boolean = AppContext.AppContext.PollingEnabled
+            AppContext.AppContext.PollingEnabled = False
             WaitForPendingWorker()
             If KnobController.IsCommunicating Then
                 KnobController.IsCommunicating = False
@@ -1747,7 +1747,7 @@ Namespace ApplicationRuntime
                     End If
                 End If
             End If
-            AppContext.AppContext.IsPollingEnabled = wasPolling
+            AppContext.AppContext.PollingEnabled = wasPolling
         End Sub
 
         Public Sub ResetCalibrationPassages()
@@ -1976,15 +1976,15 @@ Namespace ApplicationRuntime
                         Dim passwordRequested As Boolean = False
                         Dim passwordChanged As Boolean = False
                         If AppContext.AppContext.GridFilterService.Check_Parola_Tabelle(AppContext.AppContext.MainForm.Text, MelriZaCommonModule.IsGridVisible, AppContext.AppContext.Devices(0).ECTCommObj, deviceKey, startAddress.ReadOnlyAddressValue(), calibrationIndex, AppContext.AppContext.LanguageIndex, MelriZaCommonModule.OperatorName, False, passwordRequested, passwordChanged) Then
-                            Dim wasPolling As Boolean = AppContext.AppContext.IsPollingEnabled
+                            Dim wasPolling As Boolean = AppContext.AppContext.PollingEnabled
                             ' Polling is paused and the worker drained so the map is opened with
                             ' no background read running. The earlier polling state is then
                             ' restored.
-                            AppContext.AppContext.IsPollingEnabled = False
+                            AppContext.AppContext.PollingEnabled = False
                             WaitForPendingWorker()
                             result = AppContext.AppContext.Devices(0).ECTCommObj.ApriMappa(deviceKey, password, calibrationIndex, MelriZaCommonModule.IsGridVisible)
                             CheckDescriptorCompatibility(windowIndex, deviceKey, category, calibrationIndex, startAddress, descriptor)
-                            AppContext.AppContext.IsPollingEnabled = wasPolling
+                            AppContext.AppContext.PollingEnabled = wasPolling
                             If passwordChanged Then ProcessAndWindowModule.CalibrationPasswordHasChanged(category, calibrationIndex, CalibrationNotifier.GetDisplayManagerWindowName())
                         Else
                             result = False

@@ -46,9 +46,9 @@ Public Class FrmStripChartProp2
         ' Carica le lingue
         Call CalneZa.EvneZa.Carico_lingua_form(AppContext.LinguaInEsecuzione, MelriZaCommonModule.OperatorName, Me, Me.Name, False)
 
-        AddMeasure.Text = AppContext.TRMan("frmWinEditor", "WINEDITOR_POPUP_MEASURE", Nothing)
-        AddMemoryAddress.Text = AppContext.TRMan("frmWinEditor", "WINEDITOR_POPUP_MEMORYADDRESS", Nothing)
-        Delete.Text = AppContext.TRMan("frmWinEditor", "WINEDITOR_POPUP_DELETE", Nothing)
+        AddMeasure.Text = AppContext.LoadPhrase("frmWinEditor", "WINEDITOR_POPUP_MEASURE", Nothing)
+        AddMemoryAddress.Text = AppContext.LoadPhrase("frmWinEditor", "WINEDITOR_POPUP_MEMORYADDRESS", Nothing)
+        Delete.Text = AppContext.LoadPhrase("frmWinEditor", "WINEDITOR_POPUP_DELETE", Nothing)
 
         CreateDgv1DataGrid()
         CreateDgv2DataGrid()
@@ -68,20 +68,20 @@ Public Class FrmStripChartProp2
         Dim NumTask As Integer = CalibrationTools.GetActiveWindowIndex()
 
         ' Colonne trend1
-        ElementiGrid.Columns.Item("NameC").HeaderText = AppContext.TRMan("frmStripChartProp", "TXT4", Nothing).Replace(":", "")
-        ElementiGrid.Columns.Item("DescC").HeaderText = AppContext.TRMan("frmStripChartProp", "TXT1", Nothing).Replace(":", "")
-        ElementiGrid.Columns.Item("DeviceC").HeaderText = AppContext.TRMan("frmStripChartProp", "TXT0", Nothing).Replace(":", "")
-        ElementiGrid.Columns.Item("AlignC").HeaderText = AppContext.TRMan("frmStripChartProp", "TXT7", Nothing).Replace(":", "")
-        ElementiGrid.Columns.Item("MinimumC").HeaderText = AppContext.TRMan("frmStripChartProp", "TXT2", Nothing).Replace(":", "")
-        ElementiGrid.Columns.Item("MaximumC").HeaderText = AppContext.TRMan("frmStripChartProp", "TXT3", Nothing).Replace(":", "")
-        ElementiGrid.Columns.Item("LeftaxisC").HeaderText = AppContext.TRMan("frmStripChartProp", "TXT5", Nothing).Replace(":", "")
-        ElementiGrid.Columns.Item("RightaxisC").HeaderText = AppContext.TRMan("frmStripChartProp", "TXT6", Nothing).Replace(":", "")
+        ElementiGrid.Columns.Item("NameC").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "TXT4", Nothing).Replace(":", "")
+        ElementiGrid.Columns.Item("DescC").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "TXT1", Nothing).Replace(":", "")
+        ElementiGrid.Columns.Item("DeviceC").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "TXT0", Nothing).Replace(":", "")
+        ElementiGrid.Columns.Item("AlignC").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "TXT7", Nothing).Replace(":", "")
+        ElementiGrid.Columns.Item("MinimumC").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "TXT2", Nothing).Replace(":", "")
+        ElementiGrid.Columns.Item("MaximumC").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "TXT3", Nothing).Replace(":", "")
+        ElementiGrid.Columns.Item("LeftaxisC").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "TXT5", Nothing).Replace(":", "")
+        ElementiGrid.Columns.Item("RightaxisC").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "TXT6", Nothing).Replace(":", "")
 
 
-        ElementiGrid.Columns.Item("ColourC").HeaderText = AppContext.TRMan("frmStripChartProp", "CMD0", Nothing).Replace(":", "")
-        ElementiGrid.Columns.Item("PropertiesC").HeaderText = AppContext.TRMan("frmStripChartProp", "CMD10", Nothing).Replace(":", "")
-        ElementiGrid.Columns.Item("AutomaticAxisMinimumValue").HeaderText = AppContext.TRMan("frmStripChartProp", "TXT8", Nothing).Replace(":", "")
-        ElementiGrid.Columns.Item("AutomaticAxisMaximumValue").HeaderText = AppContext.TRMan("frmStripChartProp", "TXT9", Nothing).Replace(":", "")
+        ElementiGrid.Columns.Item("ColourC").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "CMD0", Nothing).Replace(":", "")
+        ElementiGrid.Columns.Item("PropertiesC").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "CMD10", Nothing).Replace(":", "")
+        ElementiGrid.Columns.Item("AutomaticAxisMinimumValue").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "TXT8", Nothing).Replace(":", "")
+        ElementiGrid.Columns.Item("AutomaticAxisMaximumValue").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "TXT9", Nothing).Replace(":", "")
 
         ElementiGrid.Rows.Clear()
 
@@ -148,20 +148,20 @@ Public Class FrmStripChartProp2
     Private Sub CreateDgv2DataGrid()
         Dim NumTask As Integer = CalibrationTools.GetActiveWindowIndex()
 
-        ElementSuperGrid.PrimaryGrid.Columns.Item("NameCS").HeaderText = AppContext.TRMan("frmStripChartProp", "TXT4", Nothing).Replace(":", "")
-        ElementSuperGrid.PrimaryGrid.Columns.Item("DescCS").HeaderText = AppContext.TRMan("frmStripChartProp", "TXT1", Nothing).Replace(":", "")
-        ElementSuperGrid.PrimaryGrid.Columns.Item("DeviceCS").HeaderText = AppContext.TRMan("frmStripChartProp", "TXT0", Nothing).Replace(":", "")
+        ElementSuperGrid.PrimaryGrid.Columns.Item("NameCS").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "TXT4", Nothing).Replace(":", "")
+        ElementSuperGrid.PrimaryGrid.Columns.Item("DescCS").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "TXT1", Nothing).Replace(":", "")
+        ElementSuperGrid.PrimaryGrid.Columns.Item("DeviceCS").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "TXT0", Nothing).Replace(":", "")
         ' Spaces become line breaks so multi-word headers wrap in the SuperGrid, e.g. "Left axis"
         ' shows on two lines. Both grids remove the colon the translated labels carry.
-        ElementSuperGrid.PrimaryGrid.Columns.Item("AlignCS").HeaderText = AppContext.TRMan("frmStripChartProp", "TXT7", Nothing).Replace(":", "").Replace(" ", Environment.NewLine)
-        ElementSuperGrid.PrimaryGrid.Columns.Item("MinimumCS").HeaderText = AppContext.TRMan("frmStripChartProp", "TXT2", Nothing).Replace(":", "").Replace(" ", Environment.NewLine)
-        ElementSuperGrid.PrimaryGrid.Columns.Item("MaximumCS").HeaderText = AppContext.TRMan("frmStripChartProp", "TXT3", Nothing).Replace(":", "").Replace(" ", Environment.NewLine)
-        ElementSuperGrid.PrimaryGrid.Columns.Item("LeftaxisCS").HeaderText = AppContext.TRMan("frmStripChartProp", "TXT5", Nothing).Replace(":", "").Replace(" ", Environment.NewLine)
-        ElementSuperGrid.PrimaryGrid.Columns.Item("RightaxisCS").HeaderText = AppContext.TRMan("frmStripChartProp", "TXT6", Nothing).Replace(":", "").Replace(" ", Environment.NewLine)
-        ElementSuperGrid.PrimaryGrid.Columns.Item("ColourCS").HeaderText = AppContext.TRMan("frmStripChartProp", "CMD0", Nothing).Replace(":", "").Replace(" ", Environment.NewLine)
-        ElementSuperGrid.PrimaryGrid.Columns.Item("PropertiesCS").HeaderText = AppContext.TRMan("frmStripChartProp", "CMD10", Nothing).Replace(":", "").Replace(" ", Environment.NewLine)
-        ElementSuperGrid.PrimaryGrid.Columns.Item("AutomaticAxisMinimumValueCS").HeaderText = AppContext.TRMan("frmStripChartProp", "TXT8", Nothing).Replace(":", "").Replace(" ", Environment.NewLine)
-        ElementSuperGrid.PrimaryGrid.Columns.Item("AutomaticAxisMaximumValueCS").HeaderText = AppContext.TRMan("frmStripChartProp", "TXT9", Nothing).Replace(":", "").Replace(" ", Environment.NewLine)
+        ElementSuperGrid.PrimaryGrid.Columns.Item("AlignCS").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "TXT7", Nothing).Replace(":", "").Replace(" ", Environment.NewLine)
+        ElementSuperGrid.PrimaryGrid.Columns.Item("MinimumCS").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "TXT2", Nothing).Replace(":", "").Replace(" ", Environment.NewLine)
+        ElementSuperGrid.PrimaryGrid.Columns.Item("MaximumCS").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "TXT3", Nothing).Replace(":", "").Replace(" ", Environment.NewLine)
+        ElementSuperGrid.PrimaryGrid.Columns.Item("LeftaxisCS").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "TXT5", Nothing).Replace(":", "").Replace(" ", Environment.NewLine)
+        ElementSuperGrid.PrimaryGrid.Columns.Item("RightaxisCS").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "TXT6", Nothing).Replace(":", "").Replace(" ", Environment.NewLine)
+        ElementSuperGrid.PrimaryGrid.Columns.Item("ColourCS").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "CMD0", Nothing).Replace(":", "").Replace(" ", Environment.NewLine)
+        ElementSuperGrid.PrimaryGrid.Columns.Item("PropertiesCS").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "CMD10", Nothing).Replace(":", "").Replace(" ", Environment.NewLine)
+        ElementSuperGrid.PrimaryGrid.Columns.Item("AutomaticAxisMinimumValueCS").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "TXT8", Nothing).Replace(":", "").Replace(" ", Environment.NewLine)
+        ElementSuperGrid.PrimaryGrid.Columns.Item("AutomaticAxisMaximumValueCS").HeaderText = AppContext.LoadPhrase("frmStripChartProp", "TXT9", Nothing).Replace(":", "").Replace(" ", Environment.NewLine)
 
         Dim ct As GridColumn
         ct = ElementSuperGrid.PrimaryGrid.Columns.Item("PropertiesCS")

@@ -16,6 +16,7 @@ Module StartupModule
         Dim starter As New RemoteDeviceManagementStartStop.RemoteDeviceManagementStartStopClass()
         starter.InitRemoting(AppContext.AppContext.RemoteDeviceManager)
         AppContext.AppContext.Devices = TalvaLor.EvneZa.GetIps(False)
+        AppContext.AppContext.RunningFromExe = True
         Return online
     End Function
 

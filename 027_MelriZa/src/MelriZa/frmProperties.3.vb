@@ -49,7 +49,7 @@ Partial Public Class frmProperties
             AddHandler _mainGrid.CurrentCellDirtyStateChanged, AddressOf EmitSelectCell
             _mainGrid.Name = "MainSettingsGrid"
             _mainGrid.Columns.Clear()
-            _mainGrid.Columns.Add("PropertyM", Trim(AppContext.GetMenuItem("frmProp", "COL_PROP", Nothing)))
+            _mainGrid.Columns.Add("PropertyM", Trim(AppContext.LoadPhrase("frmProp", "COL_PROP", Nothing)))
             _mainGrid.Columns.Add("ButtM", "")
             ' _defaultMode and ciValCol are used as column indices throughout this method. Both
             ' must refer to one of the two columns added here.
@@ -63,12 +63,12 @@ Partial Public Class frmProperties
 
             ' Labels are row-header values, so the top-left header cell is the title of that
             ' header column.
-            _mainGrid.TopLeftHeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "COL_NAME", Nothing))
+            _mainGrid.TopLeftHeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "COL_NAME", Nothing))
 
             'nome
             _mainGrid.Rows.Item(0).HeaderCell.Style.Font = stile
             _mainGrid.Rows.Item(0).DefaultCellStyle.Font = stile
-            _mainGrid.Rows.Item(0).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT70", Nothing))
+            _mainGrid.Rows.Item(0).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT70", Nothing))
             _mainGrid.Rows.Item(0).Cells(ciValCol).ReadOnly = True
             _mainGrid.Rows.Item(0).Visible = False
 
@@ -82,7 +82,7 @@ Partial Public Class frmProperties
             'instrName
             _mainGrid.Rows.Item(1).HeaderCell.Style.Font = stile
             _mainGrid.Rows.Item(1).DefaultCellStyle.Font = stile
-            _mainGrid.Rows.Item(1).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT71", Nothing))
+            _mainGrid.Rows.Item(1).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT71", Nothing))
             _mainGrid.Rows.Item(1).Cells(ciValCol).ReadOnly = True
             _mainGrid.Rows.Item(1).Visible = False
 
@@ -97,7 +97,7 @@ Partial Public Class frmProperties
             'Synchro with GUI
             _mainGrid.Rows.Item(2).HeaderCell.Style.Font = stile
             _mainGrid.Rows.Item(2).DefaultCellStyle.Font = stile
-            _mainGrid.Rows.Item(2).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT150", Nothing))
+            _mainGrid.Rows.Item(2).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT150", Nothing))
             ' The only main-grid row whose visibility comes from a parameter.
             _mainGrid.Rows.Item(2).Visible = synchroFlag
             Dim chkGuiSynchroEnCell As New DataGridViewCheckBoxCell
@@ -112,7 +112,7 @@ Partial Public Class frmProperties
             _mainGrid.Rows.Item(3).HeaderCell.Style.Font = stile
             _mainGrid.Rows.Item(3).DefaultCellStyle.Font = stile
             _mainGrid.Rows.Item(3).Cells(ciValCol).ReadOnly = False
-            _mainGrid.Rows.Item(3).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT72", Nothing))
+            _mainGrid.Rows.Item(3).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT72", Nothing))
             _mainGrid.Rows.Item(3).Visible = False
 
             bottcham = New DataGridViewButtonCell
@@ -125,7 +125,7 @@ Partial Public Class frmProperties
             _mainGrid.Rows.Item(4).HeaderCell.Style.Font = stile
             _mainGrid.Rows.Item(4).DefaultCellStyle.Font = stile
             _mainGrid.Rows.Item(4).Cells(ciValCol).ReadOnly = False
-            _mainGrid.Rows.Item(4).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT73", Nothing))
+            _mainGrid.Rows.Item(4).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT73", Nothing))
 
             Dim Samples As New DataGridViewComboBoxCell
             For index As Byte = 1 To 8
@@ -143,7 +143,7 @@ Partial Public Class frmProperties
             _mainGrid.Rows.Item(5).HeaderCell.Style.Font = stile
             _mainGrid.Rows.Item(5).DefaultCellStyle.Font = stile
             _mainGrid.Rows.Item(5).Cells(ciValCol).ReadOnly = False
-            _mainGrid.Rows.Item(5).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT74", Nothing))
+            _mainGrid.Rows.Item(5).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT74", Nothing))
             _mainGrid.Rows.Item(5).Visible = False
 
 
@@ -151,7 +151,7 @@ Partial Public Class frmProperties
             _mainGrid.Rows.Item(6).DefaultCellStyle.Font = stile
             _mainGrid.Rows.Item(6).Cells(ciValCol).ReadOnly = False
 
-            _mainGrid.Rows.Item(6).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT75", Nothing))
+            _mainGrid.Rows.Item(6).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT75", Nothing))
 
             Dim Samples2 As New DataGridViewComboBoxCell
             For index As Byte = 0 To 4
@@ -164,7 +164,7 @@ Partial Public Class frmProperties
             _mainGrid.Rows.Item(6).Visible = False
 
             'strumento
-            _mainGrid.Rows.Item(7).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT76", Nothing))
+            _mainGrid.Rows.Item(7).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT76", Nothing))
             _mainGrid.Rows.Item(7).Cells(ciValCol).ReadOnly = True
             ' Read-only display rows get the row-header back color so they read as labels rather
             ' than inputs.
@@ -174,12 +174,12 @@ Partial Public Class frmProperties
             'Scala Drive associato
             _mainGrid.Rows.Item(8).HeaderCell.Style.Font = stile
             _mainGrid.Rows.Item(8).DefaultCellStyle.Font = stile
-            _mainGrid.Rows.Item(8).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT77", Nothing))
+            _mainGrid.Rows.Item(8).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT77", Nothing))
             _mainGrid.Rows.Item(8).Cells(ciValCol).ReadOnly = False
             _mainGrid.Rows.Item(8).Visible = False
 
             'porta associata
-            _mainGrid.Rows.Item(9).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT78", Nothing))
+            _mainGrid.Rows.Item(9).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT78", Nothing))
             _mainGrid.Rows.Item(9).Cells(ciValCol).ReadOnly = True
             _mainGrid.Rows.Item(9).Cells(ciValCol).Style.BackColor = _mainGrid.RowHeadersDefaultCellStyle.BackColor
             _mainGrid.Rows.Item(9).Visible = False
@@ -187,7 +187,7 @@ Partial Public Class frmProperties
             'Settling time
             _mainGrid.Rows.Item(10).HeaderCell.Style.Font = stile
             _mainGrid.Rows.Item(10).DefaultCellStyle.Font = stile
-            _mainGrid.Rows.Item(10).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT79", Nothing))
+            _mainGrid.Rows.Item(10).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT79", Nothing))
             _mainGrid.Rows.Item(10).Cells(ciValCol).ReadOnly = False
             _mainGrid.Rows.Item(10).Visible = False
 
@@ -203,7 +203,7 @@ Partial Public Class frmProperties
             ' The Name set next is the key the page is found by.
             contenitore = New TabPage("MainSettings")
             contenitore.Name = "MainSettings"
-            contenitore.Text = Trim(AppContext.GetMenuItem("frmProp", "TAB0", Nothing))
+            contenitore.Text = Trim(AppContext.LoadPhrase("frmProp", "TAB0", Nothing))
             s = contenitore.Name
             Prop.TabPages.Add(contenitore)
             ' TabPages.Item(s) searches by Name. If two pages shared a Name, the first match would
@@ -217,7 +217,7 @@ Partial Public Class frmProperties
             _scalingGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
             AddHandler _scalingGrid.CurrentCellDirtyStateChanged, AddressOf EmitSelectCell
             _scalingGrid.Name = "ScalingGrid"
-            _scalingGrid.Columns.Add("PropertyS", Trim(AppContext.GetMenuItem("frmProp", "COL_PROP", Nothing)))
+            _scalingGrid.Columns.Add("PropertyS", Trim(AppContext.LoadPhrase("frmProp", "COL_PROP", Nothing)))
             _scalingGrid.Columns.Add("ButtS", "")
             ' No row of this grid gets a button cell, so the button column is hidden. The main,
             ' look, pot and command grids keep it at 30 pixels.
@@ -227,59 +227,59 @@ Partial Public Class frmProperties
             ' 16 rows, indices 0 to 15. The blocks below set rows out of index order, so check the
             ' count against the highest index, not against the last block.
             _scalingGrid.Rows.Add(16)
-            _scalingGrid.TopLeftHeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "COL_NAME", Nothing))
+            _scalingGrid.TopLeftHeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "COL_NAME", Nothing))
 
             'num ecart-types
             _scalingGrid.Rows.Item(0).HeaderCell.Style.Font = stile
             _scalingGrid.Rows.Item(0).DefaultCellStyle.Font = stile
-            _scalingGrid.Rows.Item(0).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT129", Nothing))
+            _scalingGrid.Rows.Item(0).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT129", Nothing))
             _scalingGrid.Rows.Item(0).Cells(ciValCol).ReadOnly = False
             _scalingGrid.Rows.Item(0).Visible = False
 
             'base 
-            _scalingGrid.Rows.Item(1).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT80", Nothing))
+            _scalingGrid.Rows.Item(1).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT80", Nothing))
             _scalingGrid.Rows.Item(1).Cells(ciValCol).ReadOnly = True
             _scalingGrid.Rows.Item(1).Cells(ciValCol).Style.BackColor = _scalingGrid.RowHeadersDefaultCellStyle.BackColor
             _scalingGrid.Rows.Item(1).Visible = False
 
             'Misura minima
-            _scalingGrid.Rows.Item(3).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT81", Nothing))
+            _scalingGrid.Rows.Item(3).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT81", Nothing))
             _scalingGrid.Rows.Item(3).Cells(ciValCol).ReadOnly = True
             _scalingGrid.Rows.Item(3).Cells(ciValCol).Style.BackColor = _scalingGrid.RowHeadersDefaultCellStyle.BackColor
             _scalingGrid.Rows.Item(3).Visible = False
 
-            _scalingGrid.Rows.Item(5).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT82", Nothing))
+            _scalingGrid.Rows.Item(5).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT82", Nothing))
             _scalingGrid.Rows.Item(5).Cells(ciValCol).ReadOnly = True
             _scalingGrid.Rows.Item(5).Cells(ciValCol).Style.BackColor = _scalingGrid.RowHeadersDefaultCellStyle.BackColor
             _scalingGrid.Rows.Item(5).Visible = False
 
-            _scalingGrid.Rows.Item(7).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT83", Nothing))
+            _scalingGrid.Rows.Item(7).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT83", Nothing))
             _scalingGrid.Rows.Item(7).Cells(ciValCol).ReadOnly = True
             _scalingGrid.Rows.Item(7).Cells(ciValCol).Style.BackColor = _scalingGrid.RowHeadersDefaultCellStyle.BackColor
             _scalingGrid.Rows.Item(7).Visible = False
 
 
             'Fattore di conversione sottoinsieme A
-            _scalingGrid.Rows.Item(9).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT84", Nothing))
+            _scalingGrid.Rows.Item(9).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT84", Nothing))
             Dim ConvFactorsA As New DataGridViewComboBoxCell
-            ConvFactorsA.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "LISTCONVDTB0", Nothing)))
-            ConvFactorsA.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "LISTCONVDTB1", Nothing)))
-            ConvFactorsA.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "LISTCONVDTB2", Nothing)))
-            ConvFactorsA.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "LISTCONVDTB3", Nothing)))
-            ConvFactorsA.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "LISTCONVDTB4", Nothing)))
-            ConvFactorsA.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "LISTCONVDTB5", Nothing)))
+            ConvFactorsA.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LISTCONVDTB0", Nothing)))
+            ConvFactorsA.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LISTCONVDTB1", Nothing)))
+            ConvFactorsA.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LISTCONVDTB2", Nothing)))
+            ConvFactorsA.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LISTCONVDTB3", Nothing)))
+            ConvFactorsA.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LISTCONVDTB4", Nothing)))
+            ConvFactorsA.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LISTCONVDTB5", Nothing)))
             ConvFactorsA.Value = ConvFactorsA.Items(0).ToString
             _scalingGrid.Rows.Item(9).Cells(ciValCol) = ConvFactorsA
             _scalingGrid.Rows.Item(9).Cells(ciValCol).ReadOnly = True
             _scalingGrid.Rows.Item(9).Visible = False
 
-            _scalingGrid.Rows.Item(11).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT90", Nothing))
+            _scalingGrid.Rows.Item(11).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT90", Nothing))
             _scalingGrid.Rows.Item(11).Cells(ciValCol).ReadOnly = True
             _scalingGrid.Rows.Item(11).Cells(ciValCol).Style.BackColor = _scalingGrid.RowHeadersDefaultCellStyle.BackColor
             _scalingGrid.Rows.Item(11).Visible = False
 
             'Fattore di conversione sottoinsieme B
-            _scalingGrid.Rows.Item(13).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT92", Nothing))
+            _scalingGrid.Rows.Item(13).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT92", Nothing))
             _scalingGrid.Rows.Item(13).Cells(ciValCol).ReadOnly = True
             _scalingGrid.Rows.Item(13).Cells(ciValCol).Style.BackColor = _scalingGrid.RowHeadersDefaultCellStyle.BackColor
             _scalingGrid.Rows.Item(13).Visible = False
@@ -287,42 +287,42 @@ Partial Public Class frmProperties
             'penson threshold
             _scalingGrid.Rows.Item(2).HeaderCell.Style.Font = stile
             _scalingGrid.Rows.Item(2).DefaultCellStyle.Font = stile
-            _scalingGrid.Rows.Item(2).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT85", Nothing))
+            _scalingGrid.Rows.Item(2).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT85", Nothing))
             _scalingGrid.Rows.Item(2).Cells(ciValCol).ReadOnly = False
             _scalingGrid.Rows.Item(2).Visible = False
 
             'penson offset
             _scalingGrid.Rows.Item(4).HeaderCell.Style.Font = stile
             _scalingGrid.Rows.Item(4).DefaultCellStyle.Font = stile
-            _scalingGrid.Rows.Item(4).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT86", Nothing))
+            _scalingGrid.Rows.Item(4).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT86", Nothing))
             _scalingGrid.Rows.Item(4).Cells(ciValCol).ReadOnly = False
             _scalingGrid.Rows.Item(4).Visible = False
 
             'text power exp
             _scalingGrid.Rows.Item(6).HeaderCell.Style.Font = stile
             _scalingGrid.Rows.Item(6).DefaultCellStyle.Font = stile
-            _scalingGrid.Rows.Item(6).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT87", Nothing))
+            _scalingGrid.Rows.Item(6).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT87", Nothing))
             _scalingGrid.Rows.Item(6).Cells(ciValCol).ReadOnly = False
             _scalingGrid.Rows.Item(6).Visible = False
 
             'text multiplication factor
             _scalingGrid.Rows.Item(8).HeaderCell.Style.Font = stile
             _scalingGrid.Rows.Item(8).DefaultCellStyle.Font = stile
-            _scalingGrid.Rows.Item(8).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT88", Nothing))
+            _scalingGrid.Rows.Item(8).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT88", Nothing))
             _scalingGrid.Rows.Item(8).Cells(ciValCol).ReadOnly = False
             _scalingGrid.Rows.Item(8).Visible = False
 
             _scalingGrid.Rows.Item(10).HeaderCell.Style.Font = stile
             _scalingGrid.Rows.Item(10).DefaultCellStyle.Font = stile
-            _scalingGrid.Rows.Item(10).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT89", Nothing))
+            _scalingGrid.Rows.Item(10).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT89", Nothing))
 
             Dim Conv2 As New DataGridViewComboBoxCell
-            Conv2.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "LISTCONV0", Nothing)))
-            Conv2.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "LISTCONV1", Nothing)))
-            Conv2.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "LISTCONV2", Nothing)))
-            Conv2.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "LISTCONV3", Nothing)))
-            Conv2.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "LISTCONV4", Nothing)))
-            Conv2.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "LISTCONV5", Nothing)))
+            Conv2.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LISTCONV0", Nothing)))
+            Conv2.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LISTCONV1", Nothing)))
+            Conv2.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LISTCONV2", Nothing)))
+            Conv2.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LISTCONV3", Nothing)))
+            Conv2.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LISTCONV4", Nothing)))
+            Conv2.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LISTCONV5", Nothing)))
             Conv2.Value = Conv2.Items(0).ToString
             _scalingGrid.Rows.Item(10).Cells(ciValCol) = Conv2
             _scalingGrid.Rows.Item(10).Cells(ciValCol).ReadOnly = False
@@ -332,14 +332,14 @@ Partial Public Class frmProperties
             'text formato subset A
             _scalingGrid.Rows.Item(12).HeaderCell.Style.Font = stile
             _scalingGrid.Rows.Item(12).DefaultCellStyle.Font = stile
-            _scalingGrid.Rows.Item(12).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT91", Nothing))
+            _scalingGrid.Rows.Item(12).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT91", Nothing))
             _scalingGrid.Rows.Item(12).Cells(ciValCol).ReadOnly = False
             _scalingGrid.Rows.Item(12).Visible = False
 
             'text formato subset B
             _scalingGrid.Rows.Item(14).HeaderCell.Style.Font = stile
             _scalingGrid.Rows.Item(14).DefaultCellStyle.Font = stile
-            _scalingGrid.Rows.Item(14).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT93", Nothing))
+            _scalingGrid.Rows.Item(14).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT93", Nothing))
 
             _scalingGrid.Rows.Item(14).Cells(ciValCol).ReadOnly = False
             _scalingGrid.Rows.Item(14).Visible = False
@@ -349,7 +349,7 @@ Partial Public Class frmProperties
 
             _scalingGrid.Rows.Item(15).HeaderCell.Style.Font = stile
             _scalingGrid.Rows.Item(15).DefaultCellStyle.Font = stile
-            _scalingGrid.Rows.Item(15).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT94", Nothing))
+            _scalingGrid.Rows.Item(15).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT94", Nothing))
             Dim chkEnCell As New DataGridViewCheckBoxCell
             _scalingGrid.Rows.Item(15).Cells(ciValCol) = chkEnCell
             _scalingGrid.Rows.Item(15).Cells(ciValCol).ReadOnly = False
@@ -363,7 +363,7 @@ Partial Public Class frmProperties
 
             contenitore = New TabPage("Scaling")
             contenitore.Name = "Scaling"
-            contenitore.Text = Trim(AppContext.GetMenuItem("frmProp", "TAB1", Nothing))
+            contenitore.Text = Trim(AppContext.LoadPhrase("frmProp", "TAB1", Nothing))
             s = contenitore.Name
             Prop.TabPages.Add(contenitore)
             Prop.TabPages.Item(s).Controls.Add(_scalingGrid)
@@ -381,51 +381,51 @@ Partial Public Class frmProperties
             'Tabella parametri
             AddHandler _appearanceGrid.CurrentCellDirtyStateChanged, AddressOf EmitSelectCell
             _appearanceGrid.Name = "LookGrid"
-            _appearanceGrid.Columns.Add("PropertyL", Trim(AppContext.GetMenuItem("frmProp", "COL_PROP", Nothing)))
+            _appearanceGrid.Columns.Add("PropertyL", Trim(AppContext.LoadPhrase("frmProp", "COL_PROP", Nothing)))
             _appearanceGrid.Columns.Add("ButtL", "")
             _appearanceGrid.Columns(_defaultMode).Width = 30
             SetPropGridCommonProperties(_appearanceGrid)
             ' 14 rows, indices 0 to 13, again filled out of index order.
             _appearanceGrid.Rows.Add(14)
-            _appearanceGrid.TopLeftHeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "COL_NAME", Nothing))
+            _appearanceGrid.TopLeftHeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "COL_NAME", Nothing))
             'assi e fondoscala
 
             'text  font dim
-            _appearanceGrid.Rows.Item(0).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT95", Nothing))
+            _appearanceGrid.Rows.Item(0).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT95", Nothing))
             _appearanceGrid.Rows.Item(0).Cells(ciValCol).ReadOnly = True
             _appearanceGrid.Rows.Item(0).Visible = False
 
             'graph area color
-            _appearanceGrid.Rows.Item(2).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT96", Nothing))
+            _appearanceGrid.Rows.Item(2).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT96", Nothing))
             _appearanceGrid.Rows.Item(2).Cells(ciValCol).ReadOnly = True
             _appearanceGrid.Rows.Item(2).Cells(ciValCol).Style.BackColor = _appearanceGrid.RowHeadersDefaultCellStyle.BackColor
             _appearanceGrid.Rows.Item(2).Visible = False
 
             'grid visibility
-            _appearanceGrid.Rows.Item(4).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT97", Nothing))
+            _appearanceGrid.Rows.Item(4).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT97", Nothing))
             _appearanceGrid.Rows.Item(4).Cells(ciValCol).ReadOnly = True
             _appearanceGrid.Rows.Item(4).Cells(ciValCol).Style.BackColor = _appearanceGrid.RowHeadersDefaultCellStyle.BackColor
             _appearanceGrid.Rows.Item(4).Visible = False
 
             ' background color
-            _appearanceGrid.Rows.Item(6).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT98", Nothing))
+            _appearanceGrid.Rows.Item(6).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT98", Nothing))
             _appearanceGrid.Rows.Item(6).Cells(ciValCol).ReadOnly = True
             _appearanceGrid.Rows.Item(6).Cells(ciValCol).Style.BackColor = _appearanceGrid.RowHeadersDefaultCellStyle.BackColor
             _appearanceGrid.Rows.Item(6).Visible = False
 
 
             ' bkg visibility
-            _appearanceGrid.Rows.Item(8).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT99", Nothing))
+            _appearanceGrid.Rows.Item(8).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT99", Nothing))
             _appearanceGrid.Rows.Item(8).Cells(ciValCol).ReadOnly = True
             _appearanceGrid.Rows.Item(8).Cells(ciValCol).Style.BackColor = _appearanceGrid.RowHeadersDefaultCellStyle.BackColor
             _appearanceGrid.Rows.Item(8).Visible = False
 
             ' border visibility
-            _appearanceGrid.Rows.Item(10).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT100", Nothing))
+            _appearanceGrid.Rows.Item(10).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT100", Nothing))
             _appearanceGrid.Rows.Item(10).Cells(ciValCol).ReadOnly = True
             Dim chkBorderEn As New DataGridViewComboBoxCell
-            chkBorderEn.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "CHK3", Nothing)))
-            chkBorderEn.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "CHK4", Nothing)))
+            chkBorderEn.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "CHK3", Nothing)))
+            chkBorderEn.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "CHK4", Nothing)))
             ' The default is Items(1), the CHK4 text, not the first entry.
             chkBorderEn.Value = chkBorderEn.Items(1).ToString
             _appearanceGrid.Rows.Item(10).Cells(ciValCol) = chkBorderEn
@@ -433,12 +433,12 @@ Partial Public Class frmProperties
 
             ' background visibility
 
-            _appearanceGrid.Rows.Item(12).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT101", Nothing))
+            _appearanceGrid.Rows.Item(12).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT101", Nothing))
             _appearanceGrid.Rows.Item(12).Cells(ciValCol).ReadOnly = True
             _appearanceGrid.Rows.Item(12).Cells(ciValCol).Style.BackColor = _appearanceGrid.RowHeadersDefaultCellStyle.BackColor
             Dim chkBkgEn As New DataGridViewComboBoxCell
-            chkBkgEn.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "CHK5", Nothing)))
-            chkBkgEn.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "CHK6", Nothing)))
+            chkBkgEn.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "CHK5", Nothing)))
+            chkBkgEn.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "CHK6", Nothing)))
             ' The default is Items(1), the CHK6 text.
             chkBkgEn.Value = chkBkgEn.Items(1).ToString
             _appearanceGrid.Rows.Item(12).Cells(ciValCol) = chkBkgEn
@@ -447,7 +447,7 @@ Partial Public Class frmProperties
             'text color
             _appearanceGrid.Rows.Item(1).HeaderCell.Style.Font = stile
             _appearanceGrid.Rows.Item(1).DefaultCellStyle.Font = stile
-            _appearanceGrid.Rows.Item(1).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT102", Nothing))
+            _appearanceGrid.Rows.Item(1).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT102", Nothing))
             _appearanceGrid.Rows.Item(1).Cells(ciValCol).ReadOnly = True
             _appearanceGrid.Rows.Item(1).Visible = False
 
@@ -459,7 +459,7 @@ Partial Public Class frmProperties
             'border color
             _appearanceGrid.Rows.Item(3).HeaderCell.Style.Font = stile
             _appearanceGrid.Rows.Item(3).DefaultCellStyle.Font = stile
-            _appearanceGrid.Rows.Item(3).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT103", Nothing))
+            _appearanceGrid.Rows.Item(3).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT103", Nothing))
             _appearanceGrid.Rows.Item(3).Cells(ciValCol).ReadOnly = True
             _appearanceGrid.Rows.Item(3).Visible = False
 
@@ -472,7 +472,7 @@ Partial Public Class frmProperties
             'background color
             _appearanceGrid.Rows.Item(5).HeaderCell.Style.Font = stile
             _appearanceGrid.Rows.Item(5).DefaultCellStyle.Font = stile
-            _appearanceGrid.Rows.Item(5).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT104", Nothing))
+            _appearanceGrid.Rows.Item(5).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT104", Nothing))
             _appearanceGrid.Rows.Item(5).Cells(ciValCol).ReadOnly = True
             _appearanceGrid.Rows.Item(5).Visible = False
 
@@ -484,7 +484,7 @@ Partial Public Class frmProperties
             'graph background color
             _appearanceGrid.Rows.Item(7).HeaderCell.Style.Font = stile
             _appearanceGrid.Rows.Item(7).DefaultCellStyle.Font = stile
-            _appearanceGrid.Rows.Item(7).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT105", Nothing))
+            _appearanceGrid.Rows.Item(7).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT105", Nothing))
             _appearanceGrid.Rows.Item(7).Cells(ciValCol).ReadOnly = True
             _appearanceGrid.Rows.Item(7).Visible = False
 
@@ -496,7 +496,7 @@ Partial Public Class frmProperties
             'graph borders color
             _appearanceGrid.Rows.Item(9).HeaderCell.Style.Font = stile
             _appearanceGrid.Rows.Item(9).DefaultCellStyle.Font = stile
-            _appearanceGrid.Rows.Item(9).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT106", Nothing))
+            _appearanceGrid.Rows.Item(9).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT106", Nothing))
             _appearanceGrid.Rows.Item(9).Cells(ciValCol).ReadOnly = True
             _appearanceGrid.Rows.Item(9).Visible = False
 
@@ -508,10 +508,10 @@ Partial Public Class frmProperties
             'background visibility
             _appearanceGrid.Rows.Item(11).HeaderCell.Style.Font = stile
             _appearanceGrid.Rows.Item(11).DefaultCellStyle.Font = stile
-            _appearanceGrid.Rows.Item(11).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT107", Nothing))
+            _appearanceGrid.Rows.Item(11).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT107", Nothing))
             Dim chkGraphBkgEn As New DataGridViewComboBoxCell
-            chkGraphBkgEn.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "CHK3", Nothing)))
-            chkGraphBkgEn.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "CHK4", Nothing)))
+            chkGraphBkgEn.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "CHK3", Nothing)))
+            chkGraphBkgEn.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "CHK4", Nothing)))
             ' Same CHK3/CHK4 list as row 10, defaulting to the CHK4 text.
             chkGraphBkgEn.Value = chkGraphBkgEn.Items(1).ToString
             _appearanceGrid.Rows.Item(11).Cells(ciValCol) = chkGraphBkgEn
@@ -522,10 +522,10 @@ Partial Public Class frmProperties
 
             _appearanceGrid.Rows.Item(13).HeaderCell.Style.Font = stile
             _appearanceGrid.Rows.Item(13).DefaultCellStyle.Font = stile
-            _appearanceGrid.Rows.Item(13).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT108", Nothing))
+            _appearanceGrid.Rows.Item(13).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT108", Nothing))
             Dim chkgren As New DataGridViewComboBoxCell
-            chkgren.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "CHK5", Nothing)))
-            chkgren.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "CHK6", Nothing)))
+            chkgren.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "CHK5", Nothing)))
+            chkgren.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "CHK6", Nothing)))
             ' Same CHK5/CHK6 list as row 12, defaulting to the CHK6 text.
             chkgren.Value = chkgren.Items(1).ToString
             _appearanceGrid.Rows.Item(13).Cells(ciValCol) = chkgren
@@ -539,7 +539,7 @@ Partial Public Class frmProperties
 
             contenitore = New TabPage("Look")
             contenitore.Name = "Look"
-            contenitore.Text = Trim(AppContext.GetMenuItem("frmProp", "TAB2", Nothing))
+            contenitore.Text = Trim(AppContext.LoadPhrase("frmProp", "TAB2", Nothing))
             s = contenitore.Name
             Prop.TabPages.Add(contenitore)
             Prop.TabPages.Item(s).Controls.Add(_appearanceGrid)
@@ -554,27 +554,27 @@ Partial Public Class frmProperties
             _ledGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
             AddHandler _ledGrid.CurrentCellDirtyStateChanged, AddressOf EmitSelectCell
             _ledGrid.Name = "LedGrid"
-            _ledGrid.Columns.Add("PropertyLed", Trim(AppContext.GetMenuItem("frmProp", "COL_PROP", Nothing)))
+            _ledGrid.Columns.Add("PropertyLed", Trim(AppContext.LoadPhrase("frmProp", "COL_PROP", Nothing)))
             _ledGrid.Columns.Add("ButtLed", "")
             _ledGrid.Columns(_defaultMode).Visible = False
 
             SetPropGridCommonProperties(_ledGrid)
             ' 9 rows, indices 0 to 8. Row 8 is set before rows 1 to 7.
             _ledGrid.Rows.Add(9)
-            _ledGrid.TopLeftHeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "COL_NAME", Nothing))
+            _ledGrid.TopLeftHeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "COL_NAME", Nothing))
 
             ' Main title
             _ledGrid.Rows.Item(0).HeaderCell.Style.Font = stile
             _ledGrid.Rows.Item(0).DefaultCellStyle.Font = stile
-            _ledGrid.Rows.Item(0).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT109", Nothing))
+            _ledGrid.Rows.Item(0).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT109", Nothing))
 
             Dim LEdColorChoice As New DataGridViewComboBoxCell
-            LEdColorChoice.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "LED_RED", Nothing)))
-            LEdColorChoice.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "LED_ORANGE", Nothing)))
-            LEdColorChoice.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "LED_YELLOW", Nothing)))
-            LEdColorChoice.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "LED_GREEN", Nothing)))
-            LEdColorChoice.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "LED_BLUE", Nothing)))
-            LEdColorChoice.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "LED_MAGENTA", Nothing)))
+            LEdColorChoice.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LED_RED", Nothing)))
+            LEdColorChoice.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LED_ORANGE", Nothing)))
+            LEdColorChoice.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LED_YELLOW", Nothing)))
+            LEdColorChoice.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LED_GREEN", Nothing)))
+            LEdColorChoice.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LED_BLUE", Nothing)))
+            LEdColorChoice.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LED_MAGENTA", Nothing)))
             LEdColorChoice.Value = LEdColorChoice.Items(0).ToString
             _ledGrid.Rows.Item(0).Cells(ciValCol) = LEdColorChoice
             _ledGrid.Rows.Item(0).Cells(ciValCol).ReadOnly = False
@@ -583,20 +583,20 @@ Partial Public Class frmProperties
             'visibile
             _ledGrid.Rows.Item(8).HeaderCell.Style.Font = stile
             _ledGrid.Rows.Item(8).DefaultCellStyle.Font = stile
-            _ledGrid.Rows.Item(8).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT130", Nothing))
+            _ledGrid.Rows.Item(8).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT130", Nothing))
             _ledGrid.Rows.Item(8).Cells(ciValCol).ReadOnly = False
             _ledGrid.Rows.Item(8).Visible = False
 
             ' tipo allarme
             _ledGrid.Rows.Item(1).HeaderCell.Style.Font = stile
             _ledGrid.Rows.Item(1).DefaultCellStyle.Font = stile
-            _ledGrid.Rows.Item(1).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT110", Nothing))
+            _ledGrid.Rows.Item(1).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT110", Nothing))
             Dim AlarmType As New DataGridViewComboBoxCell
-            AlarmType.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "ALARMBETWEEN0", Nothing)))
-            AlarmType.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "ALARMBETWEEN1", Nothing)))
-            AlarmType.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "ALARMBETWEEN2", Nothing)))
-            AlarmType.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "ALARMBETWEEN3", Nothing)))
-            AlarmType.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "ALARMBETWEEN4", Nothing)))
+            AlarmType.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "ALARMBETWEEN0", Nothing)))
+            AlarmType.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "ALARMBETWEEN1", Nothing)))
+            AlarmType.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "ALARMBETWEEN2", Nothing)))
+            AlarmType.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "ALARMBETWEEN3", Nothing)))
+            AlarmType.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "ALARMBETWEEN4", Nothing)))
             AlarmType.Value = AlarmType.Items(0).ToString
             _ledGrid.Rows.Item(1).Cells(ciValCol) = AlarmType
             _ledGrid.Rows.Item(1).Cells(ciValCol).ReadOnly = False
@@ -606,21 +606,21 @@ Partial Public Class frmProperties
             ' soglia 1
             _ledGrid.Rows.Item(2).HeaderCell.Style.Font = stile
             _ledGrid.Rows.Item(2).DefaultCellStyle.Font = stile
-            _ledGrid.Rows.Item(2).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT111", Nothing))
+            _ledGrid.Rows.Item(2).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT111", Nothing))
             _ledGrid.Rows.Item(2).Cells(ciValCol).ReadOnly = False
             _ledGrid.Rows.Item(2).Visible = False
 
             'soglia 2
             _ledGrid.Rows.Item(3).HeaderCell.Style.Font = stile
             _ledGrid.Rows.Item(3).DefaultCellStyle.Font = stile
-            _ledGrid.Rows.Item(3).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT112", Nothing))
+            _ledGrid.Rows.Item(3).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT112", Nothing))
             _ledGrid.Rows.Item(3).Cells(ciValCol).ReadOnly = False
             _ledGrid.Rows.Item(3).Visible = False
 
             'Led visible
             _ledGrid.Rows.Item(4).HeaderCell.Style.Font = stile
             _ledGrid.Rows.Item(4).DefaultCellStyle.Font = stile
-            _ledGrid.Rows.Item(4).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT125", Nothing))
+            _ledGrid.Rows.Item(4).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT125", Nothing))
             Dim chkLEDen As New DataGridViewCheckBoxCell
             _ledGrid.Rows.Item(4).Cells(ciValCol) = chkLEDen
             _ledGrid.Rows.Item(4).Cells(ciValCol).ReadOnly = False
@@ -629,14 +629,14 @@ Partial Public Class frmProperties
             ' background off color
             _ledGrid.Rows.Item(5).HeaderCell.Style.Font = stile
             _ledGrid.Rows.Item(5).DefaultCellStyle.Font = stile
-            _ledGrid.Rows.Item(5).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT113", Nothing))
+            _ledGrid.Rows.Item(5).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT113", Nothing))
             _ledGrid.Rows.Item(5).Cells(ciValCol).ReadOnly = False
             _ledGrid.Rows.Item(5).Visible = False
 
             'Led Border
             _ledGrid.Rows.Item(6).HeaderCell.Style.Font = stile
             _ledGrid.Rows.Item(6).DefaultCellStyle.Font = stile
-            _ledGrid.Rows.Item(6).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT126", Nothing))
+            _ledGrid.Rows.Item(6).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT126", Nothing))
             Dim chkLEDBorder As New DataGridViewCheckBoxCell
             _ledGrid.Rows.Item(6).Cells(ciValCol) = chkLEDBorder
             _ledGrid.Rows.Item(6).Cells(ciValCol).ReadOnly = False
@@ -645,7 +645,7 @@ Partial Public Class frmProperties
             ' background on color
             _ledGrid.Rows.Item(7).HeaderCell.Style.Font = stile
             _ledGrid.Rows.Item(7).DefaultCellStyle.Font = stile
-            _ledGrid.Rows.Item(7).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT128", Nothing))
+            _ledGrid.Rows.Item(7).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT128", Nothing))
 
             _ledGrid.Rows.Item(7).Cells(ciValCol).ReadOnly = False
             _ledGrid.Rows.Item(7).Visible = False
@@ -656,7 +656,7 @@ Partial Public Class frmProperties
 
             contenitore = New TabPage("Led")
             contenitore.Name = "Led"
-            contenitore.Text = Trim(AppContext.GetMenuItem("frmProp", "TAB3", Nothing))
+            contenitore.Text = Trim(AppContext.LoadPhrase("frmProp", "TAB3", Nothing))
             s = contenitore.Name
             Prop.TabPages.Add(contenitore)
             Prop.TabPages.Item(s).Controls.Add(_ledGrid)
@@ -671,7 +671,7 @@ Partial Public Class frmProperties
             _limitsGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
             AddHandler _limitsGrid.CurrentCellDirtyStateChanged, AddressOf EmitSelectCell
             _limitsGrid.Name = "GaugeGrid"
-            _limitsGrid.Columns.Add("PropertyGauge", Trim(AppContext.GetMenuItem("frmProp", "COL_PROP", Nothing)))
+            _limitsGrid.Columns.Add("PropertyGauge", Trim(AppContext.LoadPhrase("frmProp", "COL_PROP", Nothing)))
             _limitsGrid.Columns.Add("ButtGauge", "")
             _limitsGrid.Columns(_defaultMode).Visible = False
 
@@ -679,20 +679,20 @@ Partial Public Class frmProperties
             SetPropGridCommonProperties(_limitsGrid)
             ' 11 rows, indices 0 to 10.
             _limitsGrid.Rows.Add(11)
-            _limitsGrid.TopLeftHeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "COL_NAME", Nothing))
+            _limitsGrid.TopLeftHeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "COL_NAME", Nothing))
 
 
             'tipo selezionato: tick oppure value
             _limitsGrid.Rows.Item(0).HeaderCell.Style.Font = stile
             _limitsGrid.Rows.Item(0).DefaultCellStyle.Font = stile
 
-            _limitsGrid.Rows.Item(0).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT140", Nothing))
+            _limitsGrid.Rows.Item(0).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT140", Nothing))
             _limitsGrid.Rows.Item(0).Cells(ciValCol).ReadOnly = False
 
             _limitsGrid.Rows.Item(0).Visible = False
 
             ' numero ticks
-            _limitsGrid.Rows.Item(5).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT155", Nothing))
+            _limitsGrid.Rows.Item(5).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT155", Nothing))
             _limitsGrid.Rows.Item(5).Cells(ciValCol).Style.BackColor = _limitsGrid.RowHeadersDefaultCellStyle.BackColor
             _limitsGrid.Rows.Item(5).Cells(ciValCol).ReadOnly = True
             _limitsGrid.Rows.Item(5).Visible = False
@@ -700,12 +700,12 @@ Partial Public Class frmProperties
             ' first label
             _limitsGrid.Rows.Item(6).HeaderCell.Style.Font = stile
             _limitsGrid.Rows.Item(6).DefaultCellStyle.Font = stile
-            _limitsGrid.Rows.Item(6).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT156", Nothing))
+            _limitsGrid.Rows.Item(6).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT156", Nothing))
             _limitsGrid.Rows.Item(6).Cells(ciValCol).ReadOnly = False
             _limitsGrid.Rows.Item(6).Visible = False
 
             ' value label
-            _limitsGrid.Rows.Item(7).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT157", Nothing))
+            _limitsGrid.Rows.Item(7).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT157", Nothing))
             _limitsGrid.Rows.Item(7).Cells(ciValCol).Style.BackColor = _limitsGrid.RowHeadersDefaultCellStyle.BackColor
             _limitsGrid.Rows.Item(7).Cells(ciValCol).ReadOnly = True
             _limitsGrid.Rows.Item(7).Visible = False
@@ -713,7 +713,7 @@ Partial Public Class frmProperties
             ' interval label
             _limitsGrid.Rows.Item(8).HeaderCell.Style.Font = stile
             _limitsGrid.Rows.Item(8).DefaultCellStyle.Font = stile
-            _limitsGrid.Rows.Item(8).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT158", Nothing))
+            _limitsGrid.Rows.Item(8).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT158", Nothing))
             _limitsGrid.Rows.Item(8).Cells(ciValCol).ReadOnly = False
             _limitsGrid.Rows.Item(8).Visible = False
 
@@ -721,14 +721,14 @@ Partial Public Class frmProperties
             ' thermo=true, needle=false
             _limitsGrid.Rows.Item(1).HeaderCell.Style.Font = stile
             _limitsGrid.Rows.Item(1).DefaultCellStyle.Font = stile
-            _limitsGrid.Rows.Item(1).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT141", Nothing))
+            _limitsGrid.Rows.Item(1).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT141", Nothing))
             _limitsGrid.Rows.Item(1).Cells(ciValCol).ReadOnly = False
             _limitsGrid.Rows.Item(1).Visible = False
 
             ' bar's height
             _limitsGrid.Rows.Item(2).HeaderCell.Style.Font = stile
             _limitsGrid.Rows.Item(2).DefaultCellStyle.Font = stile
-            _limitsGrid.Rows.Item(2).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT142", Nothing))
+            _limitsGrid.Rows.Item(2).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT142", Nothing))
             _limitsGrid.Rows.Item(2).Cells(ciValCol).ReadOnly = False
             _limitsGrid.Rows.Item(2).Visible = False
 
@@ -736,7 +736,7 @@ Partial Public Class frmProperties
             'bar's color
             _limitsGrid.Rows.Item(3).HeaderCell.Style.Font = stile
             _limitsGrid.Rows.Item(3).DefaultCellStyle.Font = stile
-            _limitsGrid.Rows.Item(3).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT143", Nothing))
+            _limitsGrid.Rows.Item(3).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT143", Nothing))
             _limitsGrid.Rows.Item(3).Cells(ciValCol).ReadOnly = False
             _limitsGrid.Rows.Item(3).Visible = False
 
@@ -744,21 +744,21 @@ Partial Public Class frmProperties
             'needle's color
             _limitsGrid.Rows.Item(4).HeaderCell.Style.Font = stile
             _limitsGrid.Rows.Item(4).DefaultCellStyle.Font = stile
-            _limitsGrid.Rows.Item(4).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT144", Nothing))
+            _limitsGrid.Rows.Item(4).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT144", Nothing))
             _limitsGrid.Rows.Item(4).Cells(ciValCol).ReadOnly = False
             _limitsGrid.Rows.Item(4).Visible = False
 
             'display's color
             _limitsGrid.Rows.Item(9).HeaderCell.Style.Font = stile
             _limitsGrid.Rows.Item(9).DefaultCellStyle.Font = stile
-            _limitsGrid.Rows.Item(9).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT146", Nothing))
+            _limitsGrid.Rows.Item(9).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT146", Nothing))
             _limitsGrid.Rows.Item(9).Cells(ciValCol).ReadOnly = False
             _limitsGrid.Rows.Item(9).Visible = False
 
             'units' color
             _limitsGrid.Rows.Item(10).HeaderCell.Style.Font = stile
             _limitsGrid.Rows.Item(10).DefaultCellStyle.Font = stile
-            _limitsGrid.Rows.Item(10).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT145", Nothing))
+            _limitsGrid.Rows.Item(10).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT145", Nothing))
             _limitsGrid.Rows.Item(10).Cells(ciValCol).ReadOnly = False
             _limitsGrid.Rows.Item(10).Visible = False
 
@@ -769,7 +769,7 @@ Partial Public Class frmProperties
 
             contenitore = New TabPage("Gauge")
             contenitore.Name = "Gauge"
-            contenitore.Text = Trim(AppContext.GetMenuItem("frmProp", "TAB6", Nothing))
+            contenitore.Text = Trim(AppContext.LoadPhrase("frmProp", "TAB6", Nothing))
             s = contenitore.Name
             Prop.TabPages.Add(contenitore)
             Prop.TabPages.Item(s).Controls.Add(_limitsGrid)
@@ -785,27 +785,27 @@ Partial Public Class frmProperties
 
             AddHandler _potGrid.CurrentCellDirtyStateChanged, AddressOf EmitSelectCell
             _potGrid.Name = "PotGrid"
-            _potGrid.Columns.Add("PropertyPot", Trim(AppContext.GetMenuItem("frmProp", "COL_PROP", Nothing)))
+            _potGrid.Columns.Add("PropertyPot", Trim(AppContext.LoadPhrase("frmProp", "COL_PROP", Nothing)))
             _potGrid.Columns.Add("ButtPot", "")
             _potGrid.Columns(_defaultMode).Width = 30
 
             SetPropGridCommonProperties(_potGrid)
             ' 14 rows, indices 0 to 13.
             _potGrid.Rows.Add(14)
-            _potGrid.TopLeftHeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "COL_NAME", Nothing))
+            _potGrid.TopLeftHeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "COL_NAME", Nothing))
 
             _potGrid.Rows.Item(0).HeaderCell.Style.Font = stile
             _potGrid.Rows.Item(0).DefaultCellStyle.Font = stile
 
-            _potGrid.Rows.Item(0).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT114", Nothing))
+            _potGrid.Rows.Item(0).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT114", Nothing))
             Dim ClassiAtt As New DataGridViewComboBoxCell
-            ClassiAtt.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "OPT10", Nothing)))
-            ClassiAtt.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "OPT11", Nothing)))
-            ClassiAtt.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "OPT12", Nothing)))
-            ClassiAtt.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "OPT13", Nothing)))
-            ClassiAtt.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "OPT14", Nothing)))
-            ClassiAtt.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "OPT15", Nothing)))
-            ClassiAtt.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "OPT16", Nothing)))
+            ClassiAtt.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "OPT10", Nothing)))
+            ClassiAtt.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "OPT11", Nothing)))
+            ClassiAtt.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "OPT12", Nothing)))
+            ClassiAtt.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "OPT13", Nothing)))
+            ClassiAtt.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "OPT14", Nothing)))
+            ClassiAtt.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "OPT15", Nothing)))
+            ClassiAtt.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "OPT16", Nothing)))
 
 
             ClassiAtt.Value = ClassiAtt.Items(0).ToString
@@ -814,7 +814,7 @@ Partial Public Class frmProperties
             _potGrid.Rows.Item(0).Visible = False
 
             'single value? or average?
-            _potGrid.Rows.Item(8).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT115", Nothing))
+            _potGrid.Rows.Item(8).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT115", Nothing))
             Dim chkSingPoint As New DataGridViewCheckBoxCell
             _potGrid.Rows.Item(8).Cells(ciValCol) = chkSingPoint
             _potGrid.Rows.Item(8).Cells(ciValCol).ReadOnly = True
@@ -825,7 +825,7 @@ Partial Public Class frmProperties
             'singlepointEnabled
             _potGrid.Rows.Item(9).HeaderCell.Style.Font = stile
             _potGrid.Rows.Item(9).DefaultCellStyle.Font = stile
-            _potGrid.Rows.Item(9).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT115", Nothing))
+            _potGrid.Rows.Item(9).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT115", Nothing))
             Dim chkSingPointEn As New DataGridViewCheckBoxCell
             _potGrid.Rows.Item(9).Cells(ciValCol) = chkSingPointEn
             _potGrid.Rows.Item(9).Cells(ciValCol).ReadOnly = False
@@ -839,12 +839,12 @@ Partial Public Class frmProperties
 
             _potGrid.Rows.Item(1).HeaderCell.Style.Font = stile
             _potGrid.Rows.Item(1).DefaultCellStyle.Font = stile
-            _potGrid.Rows.Item(1).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT116", Nothing))
+            _potGrid.Rows.Item(1).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT116", Nothing))
             Dim chkHorVert As New DataGridViewComboBoxCell
-            chkHorVert.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "CHK2", Nothing)))
+            chkHorVert.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "CHK2", Nothing)))
             ' CHK2 is added before CHK1, so index 0 is the CHK2 text and the default Items(1) is
             ' the CHK1 text.
-            chkHorVert.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "CHK1", Nothing)))
+            chkHorVert.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "CHK1", Nothing)))
 
             chkHorVert.Value = chkHorVert.Items(1).ToString
             _potGrid.Rows.Item(1).Cells(ciValCol) = chkHorVert
@@ -855,7 +855,7 @@ Partial Public Class frmProperties
 
             'Centro di rotazione
 
-            _potGrid.Rows.Item(2).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT166", Nothing))
+            _potGrid.Rows.Item(2).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT166", Nothing))
             _potGrid.Rows.Item(2).Cells(ciValCol).Style.BackColor = _potGrid.RowHeadersDefaultCellStyle.BackColor
             _potGrid.Rows.Item(2).Cells(ciValCol).ReadOnly = True
             _potGrid.Rows.Item(2).Visible = False
@@ -864,13 +864,13 @@ Partial Public Class frmProperties
             'numero gradi
             _potGrid.Rows.Item(3).HeaderCell.Style.Font = stile
             _potGrid.Rows.Item(3).DefaultCellStyle.Font = stile
-            _potGrid.Rows.Item(3).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT36", Nothing))
+            _potGrid.Rows.Item(3).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT36", Nothing))
 
             _potGrid.Rows.Item(3).Cells(ciValCol).ReadOnly = False
             _potGrid.Rows.Item(3).Visible = False
 
             'vMax
-            _potGrid.Rows.Item(4).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT167", Nothing))
+            _potGrid.Rows.Item(4).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT167", Nothing))
             _potGrid.Rows.Item(4).Cells(ciValCol).Style.BackColor = _potGrid.RowHeadersDefaultCellStyle.BackColor
             _potGrid.Rows.Item(4).Cells(ciValCol).ReadOnly = True
             _potGrid.Rows.Item(4).Visible = False
@@ -879,27 +879,27 @@ Partial Public Class frmProperties
 
             _potGrid.Rows.Item(5).HeaderCell.Style.Font = stile
             _potGrid.Rows.Item(5).DefaultCellStyle.Font = stile
-            _potGrid.Rows.Item(5).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT37", Nothing))
+            _potGrid.Rows.Item(5).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT37", Nothing))
             _potGrid.Rows.Item(5).Cells(ciValCol).ReadOnly = False
             _potGrid.Rows.Item(5).Visible = False
 
 
             'middle label
-            _potGrid.Rows.Item(6).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT119", Nothing))
+            _potGrid.Rows.Item(6).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT119", Nothing))
             _potGrid.Rows.Item(6).Cells(ciValCol).ReadOnly = True
             _potGrid.Rows.Item(6).Cells(ciValCol).Style.BackColor = _potGrid.RowHeadersDefaultCellStyle.BackColor
             _potGrid.Rows.Item(6).Visible = False
 
             _potGrid.Rows.Item(7).HeaderCell.Style.Font = stile
             _potGrid.Rows.Item(7).DefaultCellStyle.Font = stile
-            _potGrid.Rows.Item(7).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT119", Nothing))
+            _potGrid.Rows.Item(7).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT119", Nothing))
             _potGrid.Rows.Item(7).Cells(ciValCol).ReadOnly = False
             _potGrid.Rows.Item(7).Visible = False
 
             'capsule color
             _potGrid.Rows.Item(11).HeaderCell.Style.Font = stile
             _potGrid.Rows.Item(11).DefaultCellStyle.Font = stile
-            _potGrid.Rows.Item(11).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT120", Nothing))
+            _potGrid.Rows.Item(11).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT120", Nothing))
             Dim chkcapsulecolor As New DataGridViewCheckBoxCell
             _potGrid.Rows.Item(11).Cells(ciValCol) = chkcapsulecolor
             _potGrid.Rows.Item(11).Cells(ciValCol).ReadOnly = False
@@ -908,7 +908,7 @@ Partial Public Class frmProperties
             'capsulevisibility
             _potGrid.Rows.Item(10).HeaderCell.Style.Font = stile
             _potGrid.Rows.Item(10).DefaultCellStyle.Font = stile
-            _potGrid.Rows.Item(10).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT121", Nothing))
+            _potGrid.Rows.Item(10).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT121", Nothing))
             Dim chkcapsulevisible As New DataGridViewCheckBoxCell
             _potGrid.Rows.Item(10).Cells(ciValCol) = chkcapsulevisible
             _potGrid.Rows.Item(10).Cells(ciValCol).ReadOnly = False
@@ -917,7 +917,7 @@ Partial Public Class frmProperties
             'correction type
             _potGrid.Rows.Item(12).HeaderCell.Style.Font = stile
             _potGrid.Rows.Item(12).DefaultCellStyle.Font = stile
-            _potGrid.Rows.Item(12).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT122", Nothing))
+            _potGrid.Rows.Item(12).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT122", Nothing))
             _potGrid.Rows.Item(12).Cells(ciValCol).ReadOnly = False
             _potGrid.Rows.Item(12).Visible = False
 
@@ -929,7 +929,7 @@ Partial Public Class frmProperties
             'correction value
             _potGrid.Rows.Item(13).HeaderCell.Style.Font = stile
             _potGrid.Rows.Item(13).DefaultCellStyle.Font = stile
-            _potGrid.Rows.Item(13).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "TXT123", Nothing))
+            _potGrid.Rows.Item(13).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT123", Nothing))
 
             Dim comboItems As New DataGridViewComboBoxCell
             Dim ord As Byte = 0
@@ -956,7 +956,7 @@ Partial Public Class frmProperties
             _potGrid.Rows.Item(13).Cells(ciValCol) = comboItems
             ' The correction list is shown read-only, with its tooltip as the explanation.
             _potGrid.Rows.Item(13).Cells(ciValCol).ReadOnly = True
-            _potGrid.Rows.Item(13).Cells(ciValCol).ToolTipText = AppContext.GetMenuItem("frmProp", "TOOLTIP_CORRECTIONTYPE", Nothing)
+            _potGrid.Rows.Item(13).Cells(ciValCol).ToolTipText = AppContext.LoadPhrase("frmProp", "TOOLTIP_CORRECTIONTYPE", Nothing)
 
             _potGrid.Rows.Item(13).Visible = False
 
@@ -967,7 +967,7 @@ Partial Public Class frmProperties
 
             contenitore = New TabPage("Pot")
             contenitore.Name = "Pot"
-            contenitore.Text = Trim(AppContext.GetMenuItem("frmProp", "TAB4", Nothing))
+            contenitore.Text = Trim(AppContext.LoadPhrase("frmProp", "TAB4", Nothing))
             s = contenitore.Name
             Prop.TabPages.Add(contenitore)
             Prop.TabPages.Item(s).Controls.Add(_potGrid)
@@ -983,7 +983,7 @@ Partial Public Class frmProperties
 
             AddHandler _commandGrid.CurrentCellDirtyStateChanged, AddressOf EmitSelectCell
             _commandGrid.Name = "CommandGrid"
-            _commandGrid.Columns.Add("PropertyCommand", Trim(AppContext.GetMenuItem("frmProp", "COL_PROP", Nothing)))
+            _commandGrid.Columns.Add("PropertyCommand", Trim(AppContext.LoadPhrase("frmProp", "COL_PROP", Nothing)))
             _commandGrid.Columns.Add("ButtM", "")
             _commandGrid.Columns(_defaultMode).Width = 30
             _commandGrid.Columns(_defaultMode).Visible = True
@@ -992,12 +992,12 @@ Partial Public Class frmProperties
             SetPropGridCommonProperties(_commandGrid)
             ' 7 rows, indices 0 to 6.
             _commandGrid.Rows.Add(7)
-            _commandGrid.TopLeftHeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "COL_NAME", Nothing))
+            _commandGrid.TopLeftHeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "COL_NAME", Nothing))
 
 
             _commandGrid.Rows.Item(0).HeaderCell.Style.Font = stile
             _commandGrid.Rows.Item(0).DefaultCellStyle.Font = stile
-            _commandGrid.Rows.Item(0).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "LABEL_COMMANDENABLE", Nothing))
+            _commandGrid.Rows.Item(0).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "LABEL_COMMANDENABLE", Nothing))
             Dim chkCommandEnableGui As New DataGridViewCheckBoxCell
             _commandGrid.Rows.Item(0).Cells(ciValCol) = chkCommandEnableGui
             _commandGrid.Rows.Item(0).Cells(ciValCol).ReadOnly = False
@@ -1008,7 +1008,7 @@ Partial Public Class frmProperties
 
             _commandGrid.Rows.Item(1).HeaderCell.Style.Font = stile
             _commandGrid.Rows.Item(1).DefaultCellStyle.Font = stile
-            _commandGrid.Rows.Item(1).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "LABEL_COMMANDVALUE_ON", Nothing))
+            _commandGrid.Rows.Item(1).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "LABEL_COMMANDVALUE_ON", Nothing))
 
             _commandGrid.Rows.Item(1).Cells(ciValCol).ReadOnly = False
 
@@ -1016,7 +1016,7 @@ Partial Public Class frmProperties
 
             _commandGrid.Rows.Item(2).HeaderCell.Style.Font = stile
             _commandGrid.Rows.Item(2).DefaultCellStyle.Font = stile
-            _commandGrid.Rows.Item(2).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "LABEL_COMMANDVALUE_OFF", Nothing))
+            _commandGrid.Rows.Item(2).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "LABEL_COMMANDVALUE_OFF", Nothing))
 
             _commandGrid.Rows.Item(2).Cells(ciValCol).ReadOnly = False
 
@@ -1024,10 +1024,10 @@ Partial Public Class frmProperties
 
             _commandGrid.Rows.Item(3).HeaderCell.Style.Font = stile
             _commandGrid.Rows.Item(3).DefaultCellStyle.Font = stile
-            _commandGrid.Rows.Item(3).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "LABEL_COMMANDIMAGE_TYPE", Nothing))
+            _commandGrid.Rows.Item(3).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "LABEL_COMMANDIMAGE_TYPE", Nothing))
             Dim comboItemsTypes As New DataGridViewComboBoxCell
-            comboItemsTypes.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "COMMANDIMAGE_BUTTON", Nothing)))
-            comboItemsTypes.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "COMMANDIMAGE_SWITCH", Nothing)))
+            comboItemsTypes.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "COMMANDIMAGE_BUTTON", Nothing)))
+            comboItemsTypes.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "COMMANDIMAGE_SWITCH", Nothing)))
 
             comboItemsTypes.Value = comboItemsTypes.Items(0).ToString
             _commandGrid.Rows.Item(3).Cells(ciValCol) = comboItemsTypes
@@ -1037,7 +1037,7 @@ Partial Public Class frmProperties
 
             _commandGrid.Rows.Item(4).HeaderCell.Style.Font = stile
             _commandGrid.Rows.Item(4).DefaultCellStyle.Font = stile
-            _commandGrid.Rows.Item(4).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "LABEL_COMMANDSHORTCUT", Nothing))
+            _commandGrid.Rows.Item(4).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "LABEL_COMMANDSHORTCUT", Nothing))
             Dim comboShortcuts As New DataGridViewComboBoxCell
             ' One-element argument array reused for every lookup. Its element is overwritten
             ' before each call.
@@ -1047,7 +1047,7 @@ Partial Public Class frmProperties
                 myStr(0) = Trim(Str(index))
                 ' Index 0 is "-", and index n from 1 to 9 is the COMMANDSHORTCUT text formatted
                 ' with the digit n. An item's position therefore equals its digit.
-                comboShortcuts.Items.Add(Trim(AppContext.GetMenuItem("frmProp", "COMMANDSHORTCUT", myStr)))
+                comboShortcuts.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "COMMANDSHORTCUT", myStr)))
             Next
             comboShortcuts.Value = comboShortcuts.Items(0).ToString
             _commandGrid.Rows.Item(4).Cells(ciValCol) = comboShortcuts
@@ -1057,7 +1057,7 @@ Partial Public Class frmProperties
 
             _commandGrid.Rows.Item(5).HeaderCell.Style.Font = stile
             _commandGrid.Rows.Item(5).DefaultCellStyle.Font = stile
-            _commandGrid.Rows.Item(5).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "LABEL_COMMANDSIZE", Nothing))
+            _commandGrid.Rows.Item(5).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "LABEL_COMMANDSIZE", Nothing))
 
 
             _commandGrid.Rows.Item(5).Cells(ciValCol).ReadOnly = False
@@ -1067,7 +1067,7 @@ Partial Public Class frmProperties
 
             _commandGrid.Rows.Item(6).HeaderCell.Style.Font = stile
             _commandGrid.Rows.Item(6).DefaultCellStyle.Font = stile
-            _commandGrid.Rows.Item(6).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "LABEL_COMMANDHUE", Nothing))
+            _commandGrid.Rows.Item(6).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "LABEL_COMMANDHUE", Nothing))
 
             Dim bottchamCmm As New DataGridViewButtonCell
             bottchamCmm.Value = "..."
@@ -1094,7 +1094,7 @@ Partial Public Class frmProperties
 
             contenitore = New TabPage("CommandP")
             contenitore.Name = "CommandP"
-            contenitore.Text = Trim(AppContext.GetMenuItem("frmProp", "TAB5", Nothing))
+            contenitore.Text = Trim(AppContext.LoadPhrase("frmProp", "TAB5", Nothing))
             s = contenitore.Name
             Prop.TabPages.Add(contenitore)
             Prop.TabPages.Item(s).Controls.Add(_commandGrid)
@@ -1111,19 +1111,19 @@ Partial Public Class frmProperties
             AddHandler _sliderGrid.CurrentCellDirtyStateChanged, AddressOf EmitSelectCell
             _sliderGrid.Name = "CustomSliderSettingsGrid"
 
-            _sliderGrid.Columns.Add("PropertyCommand", Trim(AppContext.GetMenuItem("frmProp", "COL_PROP", Nothing)))
+            _sliderGrid.Columns.Add("PropertyCommand", Trim(AppContext.LoadPhrase("frmProp", "COL_PROP", Nothing)))
             _sliderGrid.Columns.Add("ButtCommand", "")
             _sliderGrid.Columns(_defaultMode).Visible = False
 
             SetPropGridCommonProperties(_sliderGrid)
             ' 5 rows, indices 0 to 4.
             _sliderGrid.Rows.Add(5)
-            _sliderGrid.TopLeftHeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "COL_NAME", Nothing))
+            _sliderGrid.TopLeftHeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "COL_NAME", Nothing))
 
             _sliderGrid.Rows.Item(0).HeaderCell.Style.Font = stile
             _sliderGrid.Rows.Item(0).DefaultCellStyle.Font = stile
 
-            _sliderGrid.Rows.Item(0).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "LABEL_CUSTOMSLIDERMANAGEMENT", Nothing))
+            _sliderGrid.Rows.Item(0).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "LABEL_CUSTOMSLIDERMANAGEMENT", Nothing))
             Dim chkEnableCustomSliders As New DataGridViewCheckBoxCell
             _sliderGrid.Rows.Item(0).Cells(ciValCol) = chkEnableCustomSliders
             _sliderGrid.Rows.Item(0).Cells(ciValCol).ReadOnly = False
@@ -1133,7 +1133,7 @@ Partial Public Class frmProperties
             _sliderGrid.Rows.Item(1).HeaderCell.Style.Font = stile
             _sliderGrid.Rows.Item(1).DefaultCellStyle.Font = stile
 
-            _sliderGrid.Rows.Item(1).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "LABEL_CUSTOMSLIDERENABLED", Nothing))
+            _sliderGrid.Rows.Item(1).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "LABEL_CUSTOMSLIDERENABLED", Nothing))
             Dim chkEnableCustomSlidersCommon As New DataGridViewCheckBoxCell
             _sliderGrid.Rows.Item(1).Cells(ciValCol) = chkEnableCustomSlidersCommon
             _sliderGrid.Rows.Item(1).Cells(ciValCol).ReadOnly = False
@@ -1141,7 +1141,7 @@ Partial Public Class frmProperties
 
             _sliderGrid.Rows.Item(2).HeaderCell.Style.Font = stile
             _sliderGrid.Rows.Item(2).DefaultCellStyle.Font = stile
-            _sliderGrid.Rows.Item(2).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "LABEL_CUSTOMSLIDERMANUALDISABLING", Nothing))
+            _sliderGrid.Rows.Item(2).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "LABEL_CUSTOMSLIDERMANUALDISABLING", Nothing))
             Dim chkEnableCustomSlidersManualDisabling As New DataGridViewCheckBoxCell
             _sliderGrid.Rows.Item(2).Cells(ciValCol) = chkEnableCustomSlidersManualDisabling
             _sliderGrid.Rows.Item(2).Cells(ciValCol).ReadOnly = False
@@ -1149,13 +1149,13 @@ Partial Public Class frmProperties
 
             _sliderGrid.Rows.Item(3).HeaderCell.Style.Font = stile
             _sliderGrid.Rows.Item(3).DefaultCellStyle.Font = stile
-            _sliderGrid.Rows.Item(3).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "LABEL_CUSTOMSLIDERMAXSTEP", Nothing))
+            _sliderGrid.Rows.Item(3).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "LABEL_CUSTOMSLIDERMAXSTEP", Nothing))
             _sliderGrid.Rows.Item(3).Cells(ciValCol).ReadOnly = False
             _sliderGrid.Rows.Item(3).Visible = False
 
             _sliderGrid.Rows.Item(4).HeaderCell.Style.Font = stile
             _sliderGrid.Rows.Item(4).DefaultCellStyle.Font = stile
-            _sliderGrid.Rows.Item(4).HeaderCell.Value = Trim(AppContext.GetMenuItem("frmProp", "LABEL_CUSTOMSLIDERCHANGESINSTANTLYAPPLIED", Nothing))
+            _sliderGrid.Rows.Item(4).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "LABEL_CUSTOMSLIDERCHANGESINSTANTLYAPPLIED", Nothing))
             Dim chkChangesInstantlyApplied As New DataGridViewCheckBoxCell
             _sliderGrid.Rows.Item(4).Cells(ciValCol) = chkChangesInstantlyApplied
             _sliderGrid.Rows.Item(4).Cells(ciValCol).ReadOnly = False
@@ -1168,7 +1168,7 @@ Partial Public Class frmProperties
 
             contenitore = New TabPage("CustomSliderSettingsP")
             contenitore.Name = "CustomSliderSettingsP"
-            contenitore.Text = Trim(AppContext.GetMenuItem("frmProp", "TAB7", Nothing))
+            contenitore.Text = Trim(AppContext.LoadPhrase("frmProp", "TAB7", Nothing))
             s = contenitore.Name
             Prop.TabPages.Add(contenitore)
             Prop.TabPages.Item(s).Controls.Add(_sliderGrid)

@@ -407,8 +407,8 @@ RestoreUpdater:
                             Me.PushUndoState(arranged)
                             targetControl.Visible = False
 
-                            arranged.posx = currentX * AppContext.AppContext.GridStepX
-                            arranged.posy = currentY * AppContext.AppContext.GridStepY
+                            arranged.posx = currentX * AppContext.AppContext.GridStep
+                            arranged.posy = currentY * AppContext.AppContext.GridStep
 
                             Me.RenderControl(False, arranged, CalibrationTools.FlagBits, False, True, True)
                             targetControl.Visible = True

@@ -94,7 +94,7 @@ Partial Friend Class DisplayController
                     If MelriZaCommonModule.FormStates(Index).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
                         CalibrationTools.LoadColorSettings(MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
                         Dim pre As Boolean = False
-                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.vettoreDevice(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, MelriZaCommonModule.CurrentConfig.ChFormDevice, fm)
+                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, MelriZaCommonModule.CurrentConfig.ChFormDevice, fm)
                         gn = 0
                         Dim newid As Integer, KeyInCollectio1 As String
                         For i As Integer = 0 To UBound(MelriZaCommonModule.ColumnDefinitions)
@@ -117,14 +117,14 @@ Partial Friend Class DisplayController
                             If fm <> "" Then
                                 ' Address type 3 is used for ELF-oriented devices and type 2
                                 ' otherwise. If fm is empty the type is left unset.
-                                If AppContext.vettoreDevice(0).ECTCommObj.DevIDVAR(fm).ElfOriented Then cCt.VarAddressAndSize.VarSource.Type = CType(3, AddressType) Else cCt.VarAddressAndSize.VarSource.Type = CType(2, AddressType)
+                                If AppContext.Devices(0).ECTCommObj.DevIDVAR(fm).ElfOriented Then cCt.VarAddressAndSize.VarSource.Type = CType(3, AddressType) Else cCt.VarAddressAndSize.VarSource.Type = CType(2, AddressType)
                             End If
 
                             CalibrationTools.ApplyMeasureColors(MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
                             CalibrationTools.ApplyValueColors(MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
                             ' The real address is resolved only after the channel fields above are
                             ' filled in.
-                            LoadChannelFromDatabase(cCt) : AppContext.vettoreDevice(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(MelriZaCommonModule.IsGridVisible, cCt)
+                            LoadChannelFromDatabase(cCt) : AppContext.Devices(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(MelriZaCommonModule.IsGridVisible, cCt)
                             ' SamplingType is set after LoadControlFromDatabase, so the database
                             ' load cannot change it.
                             CalibrationTools.LoadControlFromDatabase(cCt, False, loadedFromDb) : cCt.SamplingType = CType(0, SamplingTypes) : cCt.CtrlAggiornabile = True : MelriZaCommonModule.ControlCache(Index).Add(cCt.ID, cCt) : BuildControl(cCt)
@@ -181,7 +181,7 @@ Partial Friend Class DisplayController
 
                     If MelriZaCommonModule.FormStates(Index).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
                         Dim pre As Boolean = False
-                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.vettoreDevice(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, MelriZaCommonModule.CurrentConfig.ChFormDevice, fm)
+                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, MelriZaCommonModule.CurrentConfig.ChFormDevice, fm)
                         gn = 0
                         Dim newid As Integer, KeyInCollectio1 As String
                         For i As Integer = 0 To UBound(MelriZaCommonModule.ColumnDefinitions)
@@ -195,12 +195,12 @@ Partial Friend Class DisplayController
                             AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(MelriZaCommonModule.CurrentConfig.ChFormDevice, cDevice, cEntity, cVariable) : cCt.DbMis_set(cDevice, cEntity, cVariable)
                             cCt.DtbChannelIndex = MelriZaCommonModule.ColumnDefinitions(i).Alignment : cCt.VarAddressAndSize.VarSource.StaticTableIndex = MelriZaCommonModule.ColumnDefinitions(i).Alignment : cCt.VarAddressAndSize.VarSource.FactoryName = MelriZaCommonModule.ColumnDefinitions(i).Name : cCt.DbMisBasePuro_set(fm)
                             If fm <> "" Then
-                                If AppContext.vettoreDevice(0).ECTCommObj.DevIDVAR(fm).ElfOriented Then cCt.VarAddressAndSize.VarSource.Type = CType(3, AddressType) Else cCt.VarAddressAndSize.VarSource.Type = CType(2, AddressType)
+                                If AppContext.Devices(0).ECTCommObj.DevIDVAR(fm).ElfOriented Then cCt.VarAddressAndSize.VarSource.Type = CType(3, AddressType) Else cCt.VarAddressAndSize.VarSource.Type = CType(2, AddressType)
                             End If
 
                             CalibrationTools.ApplyMeasureColors(MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
                             CalibrationTools.ApplyValueColors(MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
-                            LoadChannelFromDatabase(cCt) : AppContext.vettoreDevice(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(MelriZaCommonModule.IsGridVisible, cCt)
+                            LoadChannelFromDatabase(cCt) : AppContext.Devices(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(MelriZaCommonModule.IsGridVisible, cCt)
                             CalibrationTools.LoadControlFromDatabase(cCt, False, loadedFromDb) : cCt.SamplingType = CType(0, SamplingTypes) : cCt.CtrlAggiornabile = True : MelriZaCommonModule.ControlCache(Index).Add(cCt.ID, cCt) : BuildControl(cCt)
                             ' The knob range is computed after the control is cached and built.
                             KnobController.RecalculateKnobRange(Index, cCt)
@@ -281,9 +281,9 @@ Partial Friend Class DisplayController
 
                     Dim fm As String = ""
                     Dim pre As Boolean = False
-                    DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.vettoreDevice(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, MelriZaCommonModule.CurrentConfig.ChFormDevice, fm)
+                    DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, MelriZaCommonModule.CurrentConfig.ChFormDevice, fm)
                     ' isElf decides both the accept rule below and the address type of each list.
-                    Dim isElf As Boolean = AppContext.vettoreDevice(0).ECTCommObj.DevIDVAR(fm).ElfOriented
+                    Dim isElf As Boolean = AppContext.Devices(0).ECTCommObj.DevIDVAR(fm).ElfOriented
                     ' ELF-oriented devices must return a channel name. Other devices must return a
                     ' Position of 0 or more.
                     If MelriZaCommonModule.CurrentConfig.ChFormDevice <> "" And ((MelriZaCommonModule.ColumnDefinitions(0).Name <> "" And isElf) Or (MelriZaCommonModule.ColumnDefinitions(0).Position >= 0 And Not isElf)) Then
@@ -302,7 +302,7 @@ Partial Friend Class DisplayController
                             MelriZaCommonModule.FormStates(Index).CalibrationListType = tipo
                             MelriZaCommonModule.FormStates(Index).Base.DeviceCompleFileName_full = MelriZaCommonModule.CurrentConfig.ChFormDevice
                             MelriZaCommonModule.FormStates(Index).Base.DeviceShortName_base = MelriZaCommonModule.CurrentConfig.DeviceShortName
-                            If fm <> "" Then MelriZaCommonModule.FormStates(Index).Base.Devicename = AppContext.vettoreDevice(0).ECTCommObj.DevIDVAR(fm).GetDeviceKeyWithOrWithoutMultiDeviceId()
+                            If fm <> "" Then MelriZaCommonModule.FormStates(Index).Base.Devicename = AppContext.Devices(0).ECTCommObj.DevIDVAR(fm).GetDeviceKeyWithOrWithoutMultiDeviceId()
                             MelriZaCommonModule.FormStates(Index).Base.Descriptor = MelriZaCommonModule.CurrentConfig.Descriptor
                             MelriZaCommonModule.FormStates(Index).Base.Calibration1BasedIndex = MelriZaCommonModule.CurrentConfig.CalibrationIndex + 1
                             MelriZaCommonModule.FormStates(Index).Base.DescriptorCategory = MelriZaCommonModule.CurrentConfig.DescriptorCategory
@@ -340,7 +340,7 @@ Partial Friend Class DisplayController
                                 ' undo snapshot already holds it.
                                 TryLoadCalibration(AppContext.SendErrorOrReport, cCt, dtbbase, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, fm)
                                 PushUndoState(cCt)
-                                AppContext.vettoreDevice(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(MelriZaCommonModule.IsGridVisible, cCt)
+                                AppContext.Devices(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(MelriZaCommonModule.IsGridVisible, cCt)
                                 Select Case tipo
                                     Case 103
                                         cCt.SamplingType = CType(0, SamplingTypes)
@@ -429,14 +429,14 @@ Partial Friend Class DisplayController
                         ' Undo is pushed only once the database is selected.
                         PushUndoState(cCt)
                         Dim pre As Boolean = False
-                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.vettoreDevice(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, cCt.DbMisCompleto_get(), fm)
+                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, cCt.DbMisCompleto_get(), fm)
                         cCt.DbMisBasePuro_set(fm)
                         CalibrationTools.ApplyMeasureColors(MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
                         CalibrationTools.ApplyValueColors(MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
                         cCt.CustomTitle = "0x0"
                         cCt.VarAddressAndSize.VarSource.Type = CType(1, AddressType)
                         ' The address is computed with the type-1 setting made just above.
-                        cCt.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.vettoreDevice(0).ECTCommObj, fm, MelriZaCommonModule.IsGridVisible, cCt.VarAddressAndSize.VarSource.Type, cCt.VarAddressAndSize.VarSource.StaticTableIndex, "", 0UL, 0)
+                        cCt.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.Devices(0).ECTCommObj, fm, MelriZaCommonModule.IsGridVisible, cCt.VarAddressAndSize.VarSource.Type, cCt.VarAddressAndSize.VarSource.StaticTableIndex, "", 0UL, 0)
 
                         cCt.CustomScaling = New ScaleConverter
                         If tipo = 13 Then

@@ -39,8 +39,8 @@ Partial Friend Class DisplayController
                     ' The copy keeps its offset inside the selection and is shifted by whole grid
                     ' steps. For example, dx_vertice_selezione 40, incrX 3 and GridStepX 8 give
                     ' posx 64.
-                    ctrlincollato.posx = ctrlincollato.dx_vertice_selezione + incrX * AppContext.AppContext.GridStepX
-                    ctrlincollato.posy = ctrlincollato.dy_vertice_selezione + incrY * AppContext.AppContext.GridStepY
+                    ctrlincollato.posx = ctrlincollato.dx_vertice_selezione + incrX * AppContext.AppContext.GridStep
+                    ctrlincollato.posy = ctrlincollato.dy_vertice_selezione + incrY * AppContext.AppContext.GridStep
                     ctrlincollato.ID = CalibrationTools.NextControlId(CurrentWindowIndex)
                     ctrlincollato.OrdineScritturaPerLogStoreEChart = ctrlincollato.ID
                     ctrlincollato.MyKeyInCollection = CalibrationTools.BuildTimestampedId(CurrentWindowIndex, ctrlincollato.ID)
@@ -266,7 +266,7 @@ Partial Friend Class DisplayController
         Me.TryGetControl(CtrlCursor.MyKeyInCollection, visibile, SwcCopy)
         Dim CreatoDeviceDriver As Boolean
         If visibile Then
-            swidth = SwcCopy.Width * AppContext.AppContext.GridStepX
+            swidth = SwcCopy.Width * AppContext.AppContext.GridStep
             Select Case CtrlCursor.tipo
                 Case 5
                     ' Every selected tipo 5 control takes the cursor's size, whether that size is

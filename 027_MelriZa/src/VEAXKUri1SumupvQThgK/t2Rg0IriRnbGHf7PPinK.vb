@@ -161,8 +161,8 @@ Namespace VEAXKUri1SumupvQThgK
                     End If
                     ' Positions are in grid units; for example, Coord_Y 32 with GridSizeX 2 gives
                     ' posy 64.
-                    CtrlWin.posx = Coord_X * AppContext.AppContext.GridSizeX
-                    CtrlWin.posy = Coord_Y * AppContext.AppContext.GridSizeX
+                    CtrlWin.posx = Coord_X * AppContext.AppContext.GridStep
+                    CtrlWin.posy = Coord_Y * AppContext.AppContext.GridStep
 
                     Dim cAced As New Windows.Forms.Control
                     TryGetControl(CtrlWin.MyKeyInCollection, ControlFound, cAced)

@@ -279,10 +279,10 @@ Partial Module CalibrationTools
 
 				' Stored values are divided by the PPI base and rounded by CInt, which rounds
 				' halves to even: 1500 over 15 gives 100, 7.5 becomes 8 and 6.5 becomes 6.
-				Top = CInt(CInt(winDB.EFIDtbTableRecordSet("Top")) / AppContext.AppContext.PPI_Y_BASE)
-				Left = CInt(CInt(winDB.EFIDtbTableRecordSet("Left")) / AppContext.AppContext.PPI_X_BASE)
-				Height = CInt(CInt(winDB.EFIDtbTableRecordSet("Height")) / AppContext.AppContext.PPI_Y_BASE)
-				Width = CInt(CInt(winDB.EFIDtbTableRecordSet("Width")) / AppContext.AppContext.PPI_X_BASE)
+				Top = CInt(CInt(winDB.EFIDtbTableRecordSet("Top")) / AppContext.AppContext.ScaleY)
+				Left = CInt(CInt(winDB.EFIDtbTableRecordSet("Left")) / AppContext.AppContext.ScaleX)
+				Height = CInt(CInt(winDB.EFIDtbTableRecordSet("Height")) / AppContext.AppContext.ScaleY)
+				Width = CInt(CInt(winDB.EFIDtbTableRecordSet("Width")) / AppContext.AppContext.ScaleX)
 
 				ReturnValue = True
 

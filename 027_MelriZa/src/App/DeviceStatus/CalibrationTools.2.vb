@@ -356,10 +356,10 @@ Partial Module CalibrationTools
             End Try
 
             'Leggo il settaggio del chart dal database
-            winTop = CInt(xmlData.Tables("Main").Rows(0).Item("Top")) * AppContext.AppContext.TwipsPerPixelY
-            winLeft = CInt(xmlData.Tables("Main").Rows(0).Item("Left")) * AppContext.AppContext.TwipsPerPixelX
-            winWidth = CInt(xmlData.Tables("Main").Rows(0).Item("Width")) * AppContext.AppContext.TwipsPerPixelX
-            winHeight = CInt(xmlData.Tables("Main").Rows(0).Item("Height")) * AppContext.AppContext.TwipsPerPixelY
+            winTop = CInt(xmlData.Tables("Main").Rows(0).Item("Top")) * AppContext.AppContext.ScaleY
+            winLeft = CInt(xmlData.Tables("Main").Rows(0).Item("Left")) * AppContext.AppContext.ScaleX
+            winWidth = CInt(xmlData.Tables("Main").Rows(0).Item("Width")) * AppContext.AppContext.ScaleX
+            winHeight = CInt(xmlData.Tables("Main").Rows(0).Item("Height")) * AppContext.AppContext.ScaleY
             ' The smoothing value this call writes is replaced by Main's SmoothingLevel on the
             ' next line.
             ReadStripChartSettingsFromDataSet(xmlData, winIndex, chartMode, legendPreference, singleTrack, chartSecondInterval, legendDockMode, smoothingLevel)
@@ -898,13 +898,13 @@ Partial Module CalibrationTools
                             ' Positions are stored in twips. They are converted to pixels, passed
                             ' through the snapping helpers in pixel units, then converted back. At
                             ' 15 twips per pixel, 1530 twips is 102 pixels before snapping.
-                            posX = CInt(CDbl(efiDb.EFIDtbTableRecordSet("ControlPosX")) / AppContext.AppContext.TwipsPerPixelX)
-                            posY = CInt(CDbl(efiDb.EFIDtbTableRecordSet("ControlPosY")) / AppContext.AppContext.TwipsPerPixelY)
+                            posX = CInt(CDbl(efiDb.EFIDtbTableRecordSet("ControlPosX")) / AppContext.AppContext.ScaleX)
+                            posY = CInt(CDbl(efiDb.EFIDtbTableRecordSet("ControlPosY")) / AppContext.AppContext.ScaleY)
                             posX = SnapToNearestEightMultiple(posX)
                             posY = SnapToNearestEightValue(posY)
 
-                            ctrl.posx = posX * AppContext.AppContext.TwipsPerPixelX
-                            ctrl.posy = posY * AppContext.AppContext.TwipsPerPixelY
+                            ctrl.posx = posX * AppContext.AppContext.ScaleX
+                            ctrl.posy = posY * AppContext.AppContext.ScaleY
                             ctrl.CustomTitle = efiDb.EFIDtbTableRecordSet("ControlText1") ' Titolo
                             ctrl.CustomAuxiliaryText = efiDb.EFIDtbTableRecordSet("ControlText2") ' Testo ausiliario
 
@@ -1736,7 +1736,7 @@ Partial Module CalibrationTools
         ' Bounds are kept in twips and converted to pixels only here, e.g. 1000 twips at 15 twips
         ' per pixel gives 67. The window is shown only if CreateWindowForm succeeds; the steps
         ' below run either way.
-        If CreateWindowForm(winIndex, CInt(winLeft / AppContext.AppContext.TwipsPerPixelX), CInt(winTop / AppContext.AppContext.TwipsPerPixelY), CInt(winWidth / AppContext.AppContext.TwipsPerPixelX), CInt(winHeight / AppContext.AppContext.TwipsPerPixelY), windowIcon, title, description, databaseFile, False, isRealChild) Then
+        If CreateWindowForm(winIndex, CInt(winLeft / AppContext.AppContext.ScaleX), CInt(winTop / AppContext.AppContext.ScaleY), CInt(winWidth / AppContext.AppContext.ScaleX), CInt(winHeight / AppContext.AppContext.ScaleY), windowIcon, title, description, databaseFile, False, isRealChild) Then
             MelriZaCommonModule.ItemControllers(winIndex).ShowWindow()
         End If
 

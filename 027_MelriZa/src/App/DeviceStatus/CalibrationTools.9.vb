@@ -26,8 +26,8 @@ Partial Module CalibrationTools
         e.OrdineScritturaPerLogStoreEChart = CType(b.Item("Order"), Integer)
         ' Table positions are in design units and are scaled to the current screen by the per-axis
         ' factors.
-        e.posx = CType(b.Item("LocationX"), Integer) * AppContext.AppContext.ScaleFactorX
-        e.posy = CType(b.Item("LocationY"), Integer) * AppContext.AppContext.ScaleFactorY
+        e.posx = CType(b.Item("LocationX"), Integer) * AppContext.AppContext.ScaleX
+        e.posy = CType(b.Item("LocationY"), Integer) * AppContext.AppContext.ScaleY
     End Sub
 
     Private Sub CreateDeviceColumns(ByVal b As DataSet, ByVal e As String)
@@ -351,9 +351,9 @@ Partial Module CalibrationTools
         e.CustomTitlePosition = CType(b.Item("TitlePosition"), Short)
         e.CustomAuxiliaryTextPosition = CType(b.Item("UnitPosition"), Short)
         ' Widths are scaled by the X factor only, since they are horizontal lengths.
-        e.LarghezzaTesto1 = CType(b.Item("TitleWidth"), Integer) * AppContext.AppContext.ScaleFactorX
-        e.LarghezzaTesto2 = CType(b.Item("UnitWidth"), Integer) * AppContext.AppContext.ScaleFactorX
-        e.LarghezzaTestoV = CType(b.Item("ValueWidth"), Integer) * AppContext.AppContext.ScaleFactorX
+        e.LarghezzaTesto1 = CType(b.Item("TitleWidth"), Integer) * AppContext.AppContext.ScaleX
+        e.LarghezzaTesto2 = CType(b.Item("UnitWidth"), Integer) * AppContext.AppContext.ScaleX
+        e.LarghezzaTestoV = CType(b.Item("ValueWidth"), Integer) * AppContext.AppContext.ScaleX
     End Sub
 
     Private Sub CreateDescriptorColumns(ByVal b As DataSet, ByVal e As String)

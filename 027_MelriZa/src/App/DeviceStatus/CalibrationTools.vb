@@ -789,10 +789,10 @@ Partial Module CalibrationTools
             ' Titolo della finestra
             '
 
-            topwin = CInt(MyWinIniDTS.Tables("Main").Rows(0)("Top")) * AppContext.AppContext.DpiScaleY
-            leftwin = CInt(MyWinIniDTS.Tables("Main").Rows(0)("Left")) * AppContext.AppContext.DpiScaleX
-            widthWin = CInt(MyWinIniDTS.Tables("Main").Rows(0)("Width")) * AppContext.AppContext.DpiScaleX
-            heigthwin = CInt(MyWinIniDTS.Tables("Main").Rows(0)("Height")) * AppContext.AppContext.DpiScaleY
+            topwin = CInt(MyWinIniDTS.Tables("Main").Rows(0)("Top")) * AppContext.AppContext.ScaleY
+            leftwin = CInt(MyWinIniDTS.Tables("Main").Rows(0)("Left")) * AppContext.AppContext.ScaleX
+            widthWin = CInt(MyWinIniDTS.Tables("Main").Rows(0)("Width")) * AppContext.AppContext.ScaleX
+            heigthwin = CInt(MyWinIniDTS.Tables("Main").Rows(0)("Height")) * AppContext.AppContext.ScaleY
 
             '
             ' Gestione livello smoothing
@@ -962,10 +962,10 @@ Partial Module CalibrationTools
         ' If the window cannot be created, the post-creation initialisation is skipped but loading
         ' continues.
         If CreateWindowForm(newFormIndex,
-                            CInt(leftwin / AppContext.AppContext.DpiScaleX),
-                            CInt(topwin / AppContext.AppContext.DpiScaleY),
-                            CInt(widthWin / AppContext.AppContext.DpiScaleX),
-                            CInt(heigthwin / AppContext.AppContext.DpiScaleY),
+                            CInt(leftwin / AppContext.AppContext.ScaleX),
+                            CInt(topwin / AppContext.AppContext.ScaleY),
+                            CInt(widthWin / AppContext.AppContext.ScaleX),
+                            CInt(heigthwin / AppContext.AppContext.ScaleY),
                             myicon,
                             callerform,
                             uniqueid,
