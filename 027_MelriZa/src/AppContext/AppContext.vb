@@ -66,5 +66,10 @@ Module AppContext
     Public LastActionTicks As Integer
     ''' <summary>The graphics of the main window, made on its first paint.</summary>
     Public gGraphic As Graphics
+    ''' <summary>The calibration-table checks and writes (table passwords, modified arrays).</summary>
+    Public GridFilterService As CalibrationModifier
+    ''' <summary>The display windows shown as forms, by window index (ChildForm_NATIVE or ChildForm_METRO).</summary>
+    Public ChildForms() As Form
+    Public Q8pic4HomeDevice As Boolean
 End Module
 End Namespace

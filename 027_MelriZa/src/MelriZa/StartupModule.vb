@@ -15,6 +15,7 @@ Module StartupModule
         EvneZa.CaricaFileMenu("MelriZa", AppContext.AppContext.LanguageData)
         Dim starter As New RemoteDeviceManagementStartStop.RemoteDeviceManagementStartStopClass()
         starter.InitRemoting(AppContext.AppContext.RemoteDeviceManager)
+        AppContext.AppContext.GridFilterService = New TalvaLor.CalibrationModifier(AppContext.AppContext.RemoteDeviceManager, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), 3)
         AppContext.AppContext.Devices = TalvaLor.EvneZa.GetIps(False)
         AppContext.AppContext.RunningFromExe = True
         Return online

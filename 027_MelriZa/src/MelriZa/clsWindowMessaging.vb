@@ -44,7 +44,7 @@ Public Class clsWindowMessaging
                     ' nothing.
                     If bFirstTimeMinimizedWindows Then
                         MelriZaCommonModule.LeftBound = 10
-                        AppContext.AppContext.gFrmPrincipalS.CommunicationLineEnabled = False
+                        AppContext.AppContext.MainForm.CommunicationLineEnabled = False
                     End If
                 End If
             Case CommonModuleAC.WM_ECTDN_STORE_CURRENT_WORKSPACE_IN_REGISTRY
@@ -91,10 +91,10 @@ Public Class clsWindowMessaging
                 ' communication line unchanged.
                 If m.WParam.ToInt32() = 1 Then
                     MelriZaCommonModule.LeftBound = 1
-                    AppContext.AppContext.gFrmPrincipalS.CommunicationLineEnabled = False
+                    AppContext.AppContext.MainForm.CommunicationLineEnabled = False
                 ElseIf m.WParam.ToInt32() = 0 Then
                     MelriZaCommonModule.LeftBound = 2
-                    AppContext.AppContext.gFrmPrincipalS.CommunicationLineEnabled = False
+                    AppContext.AppContext.MainForm.CommunicationLineEnabled = False
                 End If
             Case CommonModuleAC.WM_ECTDN_LANGUAGE
                 MelriZaCommonModule.IsConnected = True
@@ -157,7 +157,7 @@ Public Class clsWindowMessaging
                 'ETECT4-703
 
             Case CommonModuleAC.WM_ECTDN_CLOSE
-                AppContext.AppContext.gFrmPrincipalS.propertyFormMainNumber.Enabled = True
+                AppContext.AppContext.MainForm.propertyFormMainNumber.Enabled = True
 
             Case CommonModuleAC.WM_ECTDN_NOTIFY_REQUEST
                 'avvisa quando sta per chiudere e esistono impianti da preservare: qua si va a controllare se anche gli altri display sono tutti pronti e fare o meno il close

@@ -46,14 +46,14 @@ Namespace MelriZa
                     MyPath = "Log"
                     ' Only the GENERAL mode calls this before its settings are read.
                     ApplicationState.LogService.Carica()
-                    Valore = StringModule.ValVirgole(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "AlternativeTime", False))
+                    Valore = StringModule.ValVirgole(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "AlternativeTime", False))
                     LogAlternativeTime.Text = NUM_to_STRINGA_decimali_significativi(Valore, 3)
 
                     ' This runs after the stored value has replaced the "10" default, so it checks
                     ' the loaded value.
                     ControlloIntervallo(LogAlternativeTime)
 
-                    _alternativeIntervalEnableValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeAlternativeInterval_Enable")
+                    _alternativeIntervalEnableValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeAlternativeInterval_Enable")
                     VALORELOCALE = Val(_alternativeIntervalEnableValue)
                     If VALORELOCALE = 1 Then
                         AlternativeIntervalEnable.Checked = True
@@ -61,11 +61,11 @@ Namespace MelriZa
                         AlternativeIntervalEnable.Checked = False
                     End If
 
-                    _alternativeIntervalConditionValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeAlternativeInterval_Condition")
+                    _alternativeIntervalConditionValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeAlternativeInterval_Condition")
                     TESTOLOCALE = _alternativeIntervalConditionValue
                     ConditionTextBoxAlternativeInterval.Text = TESTOLOCALE
 
-                    _alternativeIntervalAfterValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLoggingAlternativeInterval_sAfter")
+                    _alternativeIntervalAfterValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLoggingAlternativeInterval_sAfter")
                     ' If the conversion fails, the after-time falls back to "0" instead of
                     ' aborting the load.
                     Try
@@ -76,7 +76,7 @@ Namespace MelriZa
                     End Try
                     TAfterAlternativeInterval.Value = TESTOLOCALE
 
-                    _loggingEnableValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLogging_Enable")
+                    _loggingEnableValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLogging_Enable")
                     VALORELOCALE = Val(_loggingEnableValue)
                     If VALORELOCALE = 1 Then
                         AMC.Checked = True
@@ -84,23 +84,23 @@ Namespace MelriZa
                         AMC.Checked = False
                     End If
 
-                    _loggingConditionValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLogging_Condition")
+                    _loggingConditionValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLogging_Condition")
                     TESTOLOCALE = _loggingConditionValue
                     ConditionTextBox.Text = TESTOLOCALE
 
-                    _loggingBeforeValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLogging_sBefore")
+                    _loggingBeforeValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLogging_sBefore")
                     ' A negative stored before-time is clamped to 0. For example, "-5" shows as 0.
                     Valore = Val(_loggingBeforeValue) ' Secondi
                     If Valore < 0 Then Valore = 0
                     TBefore.Text = NUM_to_STRINGA_decimali_significativi(Valore, 3)
 
-                    _loggingAfterValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLogging_sAfter")
+                    _loggingAfterValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLogging_sAfter")
                     ' A negative stored after-time is clamped to 0.
                     Valore = Val(_loggingAfterValue) ' Secondi
                     If Valore < 0 Then Valore = 0
                     TAfter.Text = NUM_to_STRINGA_decimali_significativi(Valore, 3)
 
-                    _loggingForeverValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLogging_forEver")
+                    _loggingForeverValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLogging_forEver")
                     VALORELOCALE = Val(_loggingForeverValue)
                     ' A value of 1 checks forEverFlag. Any other value checks TimeAfterEnabled.
                     ' Neither control is explicitly unchecked here.
@@ -114,12 +114,12 @@ Namespace MelriZa
                 ' other.
                 Case LogModeEnum.FIXEDAREA
                     MyPath = "BackGroundLog"
-                    Valore = StringModule.ValVirgole(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "AlternativeTime", False))
+                    Valore = StringModule.ValVirgole(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "AlternativeTime", False))
                     LogAlternativeTime.Text = NUM_to_STRINGA_decimali_significativi(Valore, 3)
 
                     ControlloIntervallo(LogAlternativeTime)
 
-                    _alternativeIntervalEnableValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeAlternativeInterval_Enable")
+                    _alternativeIntervalEnableValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeAlternativeInterval_Enable")
                     VALORELOCALE = Val(_alternativeIntervalEnableValue)
                     If VALORELOCALE = 1 Then
                         AlternativeIntervalEnable.Checked = True
@@ -127,11 +127,11 @@ Namespace MelriZa
                         AlternativeIntervalEnable.Checked = False
                     End If
 
-                    _alternativeIntervalConditionValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeAlternativeInterval_Condition")
+                    _alternativeIntervalConditionValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeAlternativeInterval_Condition")
                     TESTOLOCALE = _alternativeIntervalConditionValue
                     ConditionTextBoxAlternativeInterval.Text = TESTOLOCALE
 
-                    _alternativeIntervalAfterValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLoggingAlternativeInterval_sAfter")
+                    _alternativeIntervalAfterValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLoggingAlternativeInterval_sAfter")
                     Try
                         TESTOLOCALE = Val(_alternativeIntervalAfterValue)
                     Catch ex As Exception
@@ -140,7 +140,7 @@ Namespace MelriZa
                     End Try
                     TAfterAlternativeInterval.Value = TESTOLOCALE
 
-                    _loggingEnableValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLogging_Enable")
+                    _loggingEnableValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLogging_Enable")
                     VALORELOCALE = Val(_loggingEnableValue)
                     If VALORELOCALE = 1 Then
                         AMC.Checked = True
@@ -148,21 +148,21 @@ Namespace MelriZa
                         AMC.Checked = False
                     End If
 
-                    _loggingConditionValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLogging_Condition")
+                    _loggingConditionValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLogging_Condition")
                     TESTOLOCALE = _loggingConditionValue
                     ConditionTextBox.Text = TESTOLOCALE
 
-                    _loggingBeforeValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLogging_sBefore")
+                    _loggingBeforeValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLogging_sBefore")
                     Valore = Val(_loggingBeforeValue) ' Secondi
                     If Valore < 0 Then Valore = 0
                     TBefore.Text = NUM_to_STRINGA_decimali_significativi(Valore, 3)
 
-                    _loggingAfterValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLogging_sAfter")
+                    _loggingAfterValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLogging_sAfter")
                     Valore = Val(_loggingAfterValue) ' Secondi
                     If Valore < 0 Then Valore = 0
                     TAfter.Text = NUM_to_STRINGA_decimali_significativi(Valore, 3)
 
-                    _loggingForeverValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLogging_forEver")
+                    _loggingForeverValue = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "triggerModeLogging_forEver")
                     VALORELOCALE = Val(_loggingForeverValue)
                     If VALORELOCALE = 1 Then
                         forEverFlag.Checked = True
@@ -178,7 +178,7 @@ Namespace MelriZa
             ' Time is read for every mode, from the section chosen by the Select above. Any
             ' exception while reading or converting it shows 0.
             Try
-                Valore = StringModule.ValVirgole(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "Time", False))
+                Valore = StringModule.ValVirgole(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "Time", False))
             Catch ex As Exception
                 SuperDebugPrint(ex.Message)
                 Valore = 0
@@ -188,7 +188,7 @@ Namespace MelriZa
             ControlloIntervallo(LogTime)
 
             Try
-                Valore = StringModule.ValVirgole(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "AutoSaveInterval", False))
+                Valore = StringModule.ValVirgole(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "AutoSaveInterval", False))
             Catch ex As Exception
                 SuperDebugPrint(ex.Message)
                 Valore = 0
@@ -206,7 +206,7 @@ Namespace MelriZa
             ' Auto-save is shown with zero decimals, matching the whole-second clamp limits.
             AutoSaveInterval.Text = NUM_to_STRINGA_decimali_significativi(Valore, 0)
 
-            MyPlayType = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "PlaySoundAfterAutoSaving")
+            MyPlayType = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "PlaySoundAfterAutoSaving")
             VALORELOCALE = Val(MyPlayType)
             ' Only an exact 0 (including text that Val reads as 0) leaves the sound unchecked. Any
             ' other number checks it.
@@ -217,7 +217,7 @@ Namespace MelriZa
             End If
 
             Try
-                Valore = StringModule.ValVirgole(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "StopAndRestartInterval", False))
+                Valore = StringModule.ValVirgole(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "StopAndRestartInterval", False))
             Catch ex As Exception
                 SuperDebugPrint(ex.Message)
                 Valore = 0
@@ -235,7 +235,7 @@ Namespace MelriZa
 
             ' The time column is always enabled. No stored key is read for it.
             TimeInFile.Checked = True
-            MyTimeFormat = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "TimeFormat")
+            MyTimeFormat = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "TimeFormat")
             VALORELOCALE = Val(MyTimeFormat)
             ' Both time-format options are hidden, so the user cannot change the format from this
             ' screen.
@@ -250,14 +250,14 @@ Namespace MelriZa
                 Topt_1.Checked = True
             End If
 
-            VALORELOCALE = Val(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "DeviceNameAsPrefixToChannelName"))
+            VALORELOCALE = Val(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "DeviceNameAsPrefixToChannelName"))
             If VALORELOCALE = 1 Then
                 AddDeviceNameAsPrexif.Checked = True
             Else
                 AddDeviceNameAsPrexif.Checked = False
             End If
 
-            VALORELOCALE = Val(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "ChannelName"))
+            VALORELOCALE = Val(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "ChannelName"))
             ' A value of 0 selects the custom title. Any other value, including 2, selects the
             ' factory name.
             If VALORELOCALE = 0 Then
@@ -267,7 +267,7 @@ Namespace MelriZa
             End If
 
             ' Any nonzero stored value checks the CAN-ID option.
-            VALORELOCALE = Val(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "IDCanInFile"))
+            VALORELOCALE = Val(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "IDCanInFile"))
             If VALORELOCALE = 0 Then
                 BoolAppoggio = False
             Else
@@ -275,26 +275,26 @@ Namespace MelriZa
             End If
             idcaninfile.Checked = BoolAppoggio
 
-            MyEBL = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "semi-colon_replacement")
+            MyEBL = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "semi-colon_replacement")
             ' An empty semicolon replacement is saved back as "_" so it is present on the next
             ' load.
             If MyEBL = "" Then
                 MyEBL = "_"
-                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "semi-colon_replacement", MyEBL)
+                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "semi-colon_replacement", MyEBL)
             End If
             puntoevirgola.Text = MyEBL
 
-            MyEBL = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "EBL")
+            MyEBL = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "EBL")
             ' A missing EBL key is saved as "1" on first open, so later reads and other readers
             ' see it as enabled.
             If MyEBL = "" Then
                 MyEBL = "1"
-                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "EBL", MyEBL)
+                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "EBL", MyEBL)
             End If
             ' The value is re-read from storage rather than taken from MyEBL, so the checkbox
             ' reflects what storage holds after any default was written. A missing key ends up
             ' checked.
-            VALORELOCALE = Val(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "EBL"))
+            VALORELOCALE = Val(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "EBL"))
             If VALORELOCALE = 0 Then
                 BoolAppoggio = False
             Else
@@ -302,13 +302,13 @@ Namespace MelriZa
             End If
             EBL.Checked = BoolAppoggio
 
-            MyETL = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "ETL")
+            MyETL = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "ETL")
             ' A missing key is treated the same way as EBL: it is saved as "1" and then read back.
             If MyETL = "" Then
                 MyETL = "1"
-                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "ETL", MyETL)
+                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "ETL", MyETL)
             End If
-            VALORELOCALE = Val(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "ETL"))
+            VALORELOCALE = Val(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "ETL"))
             If VALORELOCALE = 0 Then
                 BoolAppoggio = False
             Else
@@ -316,13 +316,13 @@ Namespace MelriZa
             End If
             ETL.Checked = BoolAppoggio
 
-            MyMDF = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "MDF")
+            MyMDF = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "MDF")
             ' A missing key is treated the same way as EBL: it is saved as "1" and then read back.
             If MyMDF = "" Then
                 MyMDF = "1"
-                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "MDF", MyMDF)
+                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "MDF", MyMDF)
             End If
-            VALORELOCALE = Val(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "MDF"))
+            VALORELOCALE = Val(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "MDF"))
             If VALORELOCALE = 0 Then
                 BoolAppoggio = False
             Else
@@ -330,7 +330,7 @@ Namespace MelriZa
             End If
             MDF.Checked = BoolAppoggio
 
-            MyMDFExtension = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "MDF_Extension", Trovato)
+            MyMDFExtension = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "MDF_Extension", Trovato)
             ' The Trovato flag, not an empty string, decides whether the DAT default applies. A
             ' stored empty extension is therefore kept as empty.
             If Not Trovato Then MyMDFExtension = "DAT"
@@ -339,7 +339,7 @@ Namespace MelriZa
             ' Storage is written only when the filtered extension differs from what storage
             ' currently returns. This persists both the DAT default for a missing key and any
             ' characters the filter removed.
-            If MyMDFExtension <> AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "MDF_Extension", Trovato) Then AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.MyDllManagement, AppContext.AppContext.MyCurrentIdMainDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "MDF_Extension", MyMDFExtension)
+            If MyMDFExtension <> AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "MDF_Extension", Trovato) Then AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "MDF_Extension", MyMDFExtension)
             MDFCustomExtension.Text = MyMDFExtension
 
             ' The description is cleared on every load. It is not read from storage.

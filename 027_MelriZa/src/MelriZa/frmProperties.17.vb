@@ -186,8 +186,8 @@ Partial Public Class frmProperties
 
                 ' Structural min and max converted to engineering units. Row 3 holds the minimum,
                 ' row 5 the maximum and row 7 the default.
-                Dim v1 As Double = AppContext.RemoteDevice(0).ECTCommObj.Bintoing_X(AppContext.RemoteDevice(0).ECTCommObj.ForcePositive(FormController.ActiveControl.PotMinStrutturale_ING_scaled, FormController.ActiveControl), FormController.ActiveControl)
-                Dim v2 As Double = AppContext.RemoteDevice(0).ECTCommObj.Bintoing_X(AppContext.RemoteDevice(0).ECTCommObj.ForcePositive(FormController.ActiveControl.PotMaxStrutturale_ING_scaled, FormController.ActiveControl), FormController.ActiveControl)
+                Dim v1 As Double = AppContext.Devices(0).ECTCommObj.Bintoing_X(AppContext.Devices(0).ECTCommObj.ForcePositive(FormController.ActiveControl.PotMinStrutturale_ING_scaled, FormController.ActiveControl), FormController.ActiveControl)
+                Dim v2 As Double = AppContext.Devices(0).ECTCommObj.Bintoing_X(AppContext.Devices(0).ECTCommObj.ForcePositive(FormController.ActiveControl.PotMaxStrutturale_ING_scaled, FormController.ActiveControl), FormController.ActiveControl)
 
 
                 ' Val always takes "." as the decimal separator, whatever the culture. That is why
@@ -269,7 +269,7 @@ Partial Public Class frmProperties
             End If
 
             If Not Me.dgwLimits Is Nothing Then
-                Dim cifre As Integer = AppContext.RemoteDevice(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(FormController.ActiveControl, AppContext.RemoteDevice(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get).ElfOriented)
+                Dim cifre As Integer = AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(FormController.ActiveControl, AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get).ElfOriented)
                 FormController.ActiveControl.CustomDatoDefaultInBinario_positivo = FormController.ActiveControl.DtbDatoDefaultInBinario_positivo
                 ' This conversion uses the CustomScaling and CustomConversionANDType assigned
                 ' above. Moving it before those lines would convert with the old custom settings.

@@ -114,12 +114,12 @@ Partial Module CalibrationTools
             If ChildForms Is Nothing Then
                 ' The three arrays are grown together so one index addresses a window in each.
                 ' Preserve keeps windows already created, and the arrays are never shrunk.
-                ReDim Preserve ECTScreenContents(indice)
+                ReDim Preserve ScreenContents(indice)
                 ReDim Preserve ChildForms(indice)
                 ReDim Preserve ItemControllers(indice)
             Else
                 If indice >= ChildForms.Length Then
-                    ReDim Preserve ECTScreenContents(indice)
+                    ReDim Preserve ScreenContents(indice)
                     ReDim Preserve ChildForms(indice)
                     ReDim Preserve ItemControllers(indice)
                 End If
@@ -177,8 +177,8 @@ Partial Module CalibrationTools
                 If Not visibleParent Then barradima = MainWindowModule.EnsureHiddenTab()
                 ItemControllers(indice).TitoloTabProcessPage = barradima
             Else
-                ECTScreenContents(indice) = New ScreenContent(indice) With {.Visible = False, .Text = NormalizeDevicePath(testoformattivo)}
-                Dim nuovaFinestra As New FinestraObj(ECTScreenContents(indice), ECTScreenContents(indice), indice)
+                ScreenContents(indice) = New ScreenContent(indice) With {.Visible = False, .Text = NormalizeDevicePath(testoformattivo)}
+                Dim nuovaFinestra As New FinestraObj(ScreenContents(indice), ScreenContents(indice), indice)
                 nuovaFinestra.SetChildLeft(x)
                 nuovaFinestra.SetChildTop(y)
                 nuovaFinestra.SetChildWidth(lungh)
@@ -212,7 +212,7 @@ Partial Module CalibrationTools
 
                 Dim itemContainer1 As New DevComponents.DotNetBar.DockContainerItem()
                 itemContainer1.Text = NormalizeDevicePath(testoformattivo)
-                itemContainer1.Control = ECTScreenContents(indice)
+                itemContainer1.Control = ScreenContents(indice)
                 presenceindex = mybar.Items.Add(itemContainer1)
 
                 ' A hidden bar is shown and laid out again so the new tab becomes visible.
