@@ -71,5 +71,7 @@ Module AppContext
     ''' <summary>The display windows shown as forms, by window index (ChildForm_NATIVE or ChildForm_METRO).</summary>
     Public ChildForms() As Form
     Public Q8pic4HomeDevice As Boolean
+    ''' <summary>The alarm on the ECU's channels (frmAlarm, the toolbar's alarm button).</summary>
+    Public AlarmManager As New MelriZa.AlarmManager()
 End Module
 End Namespace

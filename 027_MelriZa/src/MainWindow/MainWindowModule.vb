@@ -1619,7 +1619,7 @@ Module MainWindowModule
 
         Dim b_savectrlm As Boolean = AppContext.AppContext.IsModalOpen
         AppContext.AppContext.IsModalOpen = True
-        Dim frmcopy As New Options
+        Dim frmcopy As New frmSetCom
 
 
         frmcopy.ShowDialog(frmMDI)

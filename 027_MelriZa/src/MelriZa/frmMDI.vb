@@ -601,7 +601,7 @@ Public Class frmMDI
     End Sub
 
     Private Sub debugbutton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles debugbutton.Click
-        Dim OptionsForm As New Options()
+        Dim OptionsForm As New frmSetCom()
         OptionsForm.ShowDialog()
     End Sub
 
