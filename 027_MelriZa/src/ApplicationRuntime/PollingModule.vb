@@ -1731,7 +1731,7 @@ Namespace ApplicationRuntime
                     KnobController.IsCommunicating = False
                     KnobController.HandleKnobLinkState()
                     MainWindowModule.SetPotCommandOff()
-                    MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageIndex, MelriZaCommonModule.OperatorName, MsgBoxStyle.Exclamation, 97, Nothing)
+                    MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.Exclamation, 97, Nothing)
                 Else
                     KnobController.IsCommunicating = True
                     KnobController.HandleKnobLinkState()
@@ -1975,7 +1975,7 @@ Namespace ApplicationRuntime
                     If checkPassword Then
                         Dim passwordRequested As Boolean = False
                         Dim passwordChanged As Boolean = False
-                        If AppContext.AppContext.GridFilterService.Check_Parola_Tabelle(AppContext.AppContext.MainForm.Text, MelriZaCommonModule.IsGridVisible, AppContext.AppContext.Devices(0).ECTCommObj, deviceKey, startAddress.ReadOnlyAddressValue(), calibrationIndex, AppContext.AppContext.LanguageIndex, MelriZaCommonModule.OperatorName, False, passwordRequested, passwordChanged) Then
+                        If AppContext.AppContext.GridFilterService.Check_Parola_Tabelle(AppContext.AppContext.MainForm.Text, MelriZaCommonModule.IsGridVisible, AppContext.AppContext.Devices(0).ECTCommObj, deviceKey, startAddress.ReadOnlyAddressValue(), calibrationIndex, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, False, passwordRequested, passwordChanged) Then
                             Dim wasPolling As Boolean = AppContext.AppContext.PollingEnabled
                             ' Polling is paused and the worker drained so the map is opened with
                             ' no background read running. The earlier polling state is then
@@ -2155,7 +2155,7 @@ Namespace ApplicationRuntime
                         If Not tableStart.IsOK() Then
                             If Not silent Then
                                 Dim noArgs() As String = New String() {}
-                                MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageIndex, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 32, noArgs)
+                                MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 32, noArgs)
                             End If
                             deviceDataSet.Dispose()
                             Return address

@@ -394,8 +394,8 @@ Partial Public Class Controllo_tipo_CalibrationArray
             changed_array = _dataModified
 
             AppContext.AppContext.GridFilterService.InizializzaDati(0, FormStates(_currentIndex).Base, _
-                                                                      ArrayOfModifiedBytes, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, oggettoInModifica, AppContext.AppContext.CurrentLanguageStoreName, _
-                                                                      AppContext.AppContext.CurrentLanguageIndex, OperatorName, CInt(ThresholdLevel), vettore_convertito_Vis, vettore_taratura_convertito, _
+                                                                      ArrayOfModifiedBytes, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, oggettoInModifica, AppContext.AppContext.LanguageData, _
+                                                                      AppContext.AppContext.LanguageData, OperatorName, CInt(ThresholdLevel), vettore_convertito_Vis, vettore_taratura_convertito, _
                                                                       changed_array, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, _
                                                                       HeaderHeight, GetRowCount2(), GetColumnCount2(), oggettoInModifica.Bp2Count, oggettoInModifica.Bp1Count, IsRefreshing, NextIndex, FormStates(_currentIndex).CalibrazionePassaggio)
 
@@ -453,7 +453,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         ' refreshed and the POST step runs whether or not the write succeeded.
         If Not ok Then
             Dim msg_in As String() = {Str(FormStates(_currentIndex).Base.DD_ByteUpdateDelay)}
-            Dim msg As MsgBoxResult = DialogService.MessageBoxHelper.MsgBoxExtendedBufferedWithoutCheckbox(AppContext.AppContext.DeviceManager_Message_manager, AppContext.AppContext.CurrentLanguageStoreName, AppContext.AppContext.CurrentLanguageIndex, OperatorName, MsgBoxStyle.OkOnly, 34, msg_in)
+            Dim msg As MsgBoxResult = DialogService.MessageBoxHelper.MsgBoxExtendedBufferedWithoutCheckbox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 34, msg_in)
         End If
 
         DopoModificaSu_Grid_New()

@@ -593,7 +593,7 @@ Public Class frmMDI
                     If AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Then
                         AppContext.AppContext.MainForm.AlarmCommand.Image = My.Resources.blue_light_hi
                     Else
-                        MessageBoxHelper.ShowMessage(Me, AppContext.AppContext.AlarmMessage, AppContext.AppContext.AlarmTitle, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 600, New String() {})
+                        MessageBoxHelper.ShowMessage(Me, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 600, New String() {})
                     End If
                 End If
             End If

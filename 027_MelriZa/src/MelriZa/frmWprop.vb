@@ -7,7 +7,7 @@ Public Class frmWprop
     Public windowindex As Integer
     Private Sub frmWprop_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
 
-        Call CalneZa.EvneZa.Carico_lingua_form(AppContext.AppContext.LanguageIndex, MelriZaCommonModule.OperatorName, Me, MyBase.Name, False)
+        Call CalneZa.EvneZa.Carico_lingua_form(AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, Me, MyBase.Name, False)
         Dim openFlag As Boolean
         Dim Filename As String
         Select Case windowindex

@@ -487,7 +487,7 @@ SkipAll:
             'VERIFICA ADDRESS INIZIO ED END AMM X PROCEDERE CON VERIFICA PAROLA
             If editableRows.Length < mapIndex Then
                 messageArgs = New String() {Str(mapIndex)}
-                messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 31, messageArgs)
+                messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 31, messageArgs)
                 Exit Sub
             End If
 
@@ -500,7 +500,7 @@ SkipAll:
             If pot.Parola_richiesta = True Then
                 If wordFlagAddress.IsOK = False Then
                     messageArgs = New String(-1) {}
-                    messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 32, messageArgs)
+                    messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 32, messageArgs)
                     Exit Sub
                 End If
                 ' The word sits at the same distance before the table as the flag does before the
@@ -526,7 +526,7 @@ SkipAll:
             If pot.Parola_richiesta = True Then
                 checkSkipped = False
                 passwordChanged = False
-                If AppContext.AppContext.GridFilterService.Check_Parola_Tabelle(CType(AppContext.AppContext.MainForm, Form).Text, MelriZaCommonModule.IsGridVisible, AppContext.AppContext.Devices(0).ECTCommObj, deviceName, wordAddress.ReadOnlyAddressValue(), mapIndex, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName, False, checkSkipped, passwordChanged) = True Then
+                If AppContext.AppContext.GridFilterService.Check_Parola_Tabelle(CType(AppContext.AppContext.MainForm, Form).Text, MelriZaCommonModule.IsGridVisible, AppContext.AppContext.Devices(0).ECTCommObj, deviceName, wordAddress.ReadOnlyAddressValue(), mapIndex, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, False, checkSkipped, passwordChanged) = True Then
                     passwordOk = True
 
                     AppContext.AppContext.Devices(0).ECTCommObj.ApriMappa(deviceName, passwordContent, mapIndex, MelriZaCommonModule.IsGridVisible)
@@ -1175,7 +1175,7 @@ SkipAll:
             If hasEditable = False Then
                 Dim emptyArgs As String()
                 emptyArgs = {}
-                messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 145, emptyArgs)
+                messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 145, emptyArgs)
                 GoTo StoreDone
             End If
         Else
@@ -2195,7 +2195,7 @@ DownloadDone:
             lineIndex = lineIndex + 1
             If lineIndex > lastLine Then
                 Dim messageArgs As String() = {Str(lineIndex)}
-                messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 36, messageArgs)
+                messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 36, messageArgs)
             Else
                 text = lines(lineIndex).Text
                 ' A type-3 line continues the record and is parsed into the next lineNumber. Any
@@ -2298,7 +2298,7 @@ DownloadDone:
     Public Sub ShowCalibrationError(ByVal deviceName As String)
         Dim messageResult As MsgBoxResult
         Dim messageArgs As String() = {deviceName}
-        messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 33, messageArgs)
+        messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 33, messageArgs)
     End Sub
 
     ''' <summary>
@@ -2745,7 +2745,7 @@ DownloadDone:
 
                 CalneZa.EvneZa.RicavaVariabiliFormule(deviceDataset, formulaVariables, Trim(control.StoreDescriptorName))
 
-                Dim limits As TalvaLor.ECTLimitsClass = New TalvaLor.ECTLimitsClass(AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.GridFilterService, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName)
+                Dim limits As TalvaLor.ECTLimitsClass = New TalvaLor.ECTLimitsClass(AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.GridFilterService, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName)
                 If limits.Leggi_valori_formula_on_line(CType(AppContext.AppContext.MainForm, Form).Text, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), ownerForm, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, control.DbMisCompleto_get(), 1, formulaVariables) Then
                     Dim minValue, maxValue As Double
 
@@ -2774,7 +2774,7 @@ DownloadDone:
 
         End If
         If pot.LimitBasedCalibrationScalings = True And pot.LimitsData = False Then
-            Dim limits As TalvaLor.ECTLimitsClass = New TalvaLor.ECTLimitsClass(AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.GridFilterService, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName)
+            Dim limits As TalvaLor.ECTLimitsClass = New TalvaLor.ECTLimitsClass(AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.GridFilterService, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName)
 
             ' Indexes 0 to 30 allow LimitType up to 20, because ApplyLimitScaling also reads
             ' LimitType + 10.
@@ -2962,14 +2962,14 @@ Done:
                         If typeRows.Length = 1 Then
                             Dim messageArgs As String() = {control.StoreDescriptorName.Trim, control.CustomTitle.Trim & " (" & control.CustomDescription.Trim & ")", CStr(typeRows(0).Item("ID")).Trim}
                             Dim messageResult As MsgBoxResult
-                            messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 37, messageArgs)
+                            messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 37, messageArgs)
 
                             control.StoreDescriptorName = CType(typeRows(0).Item("ID"), String)
                             MelriZaCommonModule.ItemControllers(windowIndex).Modified(True)
                         Else
                             Dim messageArgs As String() = {control.StoreDescriptorName.Trim, control.CustomTitle.Trim & " (" & control.CustomDescription.Trim & ")"}
                             Dim messageResult As MsgBoxResult
-                            messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.MessageDatabase, AppContext.AppContext.LanguageCode, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 38, messageArgs)
+                            messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 38, messageArgs)
 
                             control.StoreDescriptorName = ""
                             MelriZaCommonModule.ItemControllers(windowIndex).Modified(True)

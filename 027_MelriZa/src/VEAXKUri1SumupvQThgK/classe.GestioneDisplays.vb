@@ -428,7 +428,7 @@ Partial Friend Class DisplayController
                 End If
             End If
 
-            risultato = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.SaveChangesMessage, AppContext.AppContext.SaveChangesTitle, AppContext.AppContext.SaveChangesIcon, OperatorName, options, 9, objrepname)
+            risultato = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, options, 9, objrepname)
             If risultato = MsgBoxResult.Yes Then
                 CalibrationTools.OpenOrSaveDatabase(SpyNumber, False, False)
 

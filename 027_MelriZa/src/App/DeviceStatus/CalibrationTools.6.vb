@@ -73,8 +73,8 @@ Partial Module CalibrationTools
             Do
 
                 newFilename = Trim(UCase(MessageBoxHelper.getFileNameByUser(AppContext.AppContext.MainForm,
-                                                                            AppContext.AppContext.LanguageCode,
-                                                                            AppContext.AppContext.MessageTable,
+                                                                            AppContext.AppContext.LanguageData,
+                                                                            AppContext.AppContext.LanguageData,
                                                                             MelriZaCommonModule.OperatorName,
                                                                             listOfAvailableFileTypes.displays,
                                                                             New String() {},
@@ -90,8 +90,8 @@ Partial Module CalibrationTools
 
                 If Not isValidName Then
                     Call MessageBoxHelper.MsgBoxEX(AppContext.AppContext.MainForm,
-                                                   AppContext.AppContext.LanguageCode,
-                                                   AppContext.AppContext.MessageTable,
+                                                   AppContext.AppContext.LanguageData,
+                                                   AppContext.AppContext.LanguageData,
                                                    MelriZaCommonModule.OperatorName,
                                                    MsgBoxStyle.OkOnly, 21, New String() {})
                 Else
@@ -105,8 +105,8 @@ Partial Module CalibrationTools
                     ' for a name.
                     If Directory.Exists(newDirectory) Then
                         Call MessageBoxHelper.MsgBoxEX(AppContext.AppContext.MainForm,
-                                                       AppContext.AppContext.LanguageCode,
-                                                       AppContext.AppContext.MessageTable,
+                                                       AppContext.AppContext.LanguageData,
+                                                       AppContext.AppContext.LanguageData,
                                                        MelriZaCommonModule.OperatorName,
                                                        MsgBoxStyle.OkOnly, 17, New String() {})
                     Else
@@ -151,8 +151,8 @@ Partial Module CalibrationTools
             While 1
 
                 newFilename = Trim(UCase(MessageBoxHelper.getFileNameByUser(AppContext.AppContext.MainForm,
-                                                                            AppContext.AppContext.LanguageCode,
-                                                                            AppContext.AppContext.MessageTable,
+                                                                            AppContext.AppContext.LanguageData,
+                                                                            AppContext.AppContext.LanguageData,
                                                                             MelriZaCommonModule.OperatorName,
                                                                             listOfAvailableFileTypes.fileNameOnly,
                                                                             New String() {},
@@ -171,8 +171,8 @@ Partial Module CalibrationTools
             DBfilename = newFilename
             ' No is the default button, and any answer other than Yes abandons the save.
             msgResult = MessageBoxHelper.MsgBoxEX(AppContext.AppContext.MainForm,
-                                                  AppContext.AppContext.LanguageCode,
-                                                  AppContext.AppContext.MessageTable,
+                                                  AppContext.AppContext.LanguageData,
+                                                  AppContext.AppContext.LanguageData,
                                                   MelriZaCommonModule.OperatorName,
                                                   MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 143, New String() {DBfilename})
 
@@ -195,8 +195,8 @@ Partial Module CalibrationTools
                 If (File.Exists(newPath)) Then
                     ' Only an explicit No stops the overwrite.
                     msgResult1 = MessageBoxHelper.MsgBoxEX(AppContext.AppContext.MainForm,
-                                                           AppContext.AppContext.LanguageCode,
-                                                           AppContext.AppContext.MessageTable,
+                                                           AppContext.AppContext.LanguageData,
+                                                           AppContext.AppContext.LanguageData,
                                                            MelriZaCommonModule.OperatorName,
                                                            MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 25, New String() {" " & newPath})
 
@@ -221,8 +221,8 @@ Partial Module CalibrationTools
 
                 If File.Exists(fileName) Then
                     msgResult1 = MessageBoxHelper.MsgBoxEX(AppContext.AppContext.MainForm,
-                                                           AppContext.AppContext.LanguageCode,
-                                                           AppContext.AppContext.MessageTable,
+                                                           AppContext.AppContext.LanguageData,
+                                                           AppContext.AppContext.LanguageData,
                                                            MelriZaCommonModule.OperatorName,
                                                            MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 25,
                                                            New String() {" " & System.IO.Path.GetFileNameWithoutExtension(fileName)})
