@@ -154,14 +154,14 @@ Partial Public Class frmProperties
                                                         If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
                                                             Dim labeltext As String
 
-                                                            labeltext = _mainGrid.Rows(3).Cells(ValoreColonna).Value
+                                                            labeltext = _mainGrid.Rows(3).Cells(_valueColumn).Value
                                                             If Not labeltext.StartsWith("*") And Not labeltext.StartsWith("0x") Then
                                                                 MelriZaCommonModule.ColumnDefinitions(0).Name = labeltext
                                                             End If
                                                         Else
                                                             Dim labeltextAddress As String
 
-                                                            labeltextAddress = _mainGrid.Rows(3).Cells(ValoreColonna).Value
+                                                            labeltextAddress = _mainGrid.Rows(3).Cells(_valueColumn).Value
 
                                                             ' On other devices row 3 holds "*N", which gives
                                                             ' index N. For example "*12" becomes Alignment 12
@@ -252,7 +252,7 @@ Partial Public Class frmProperties
                                             ' and the row is still shown.
                                             If EnabledRow(_appearanceGrid, 3) Then
                                                 Try
-                                                    _appearanceGrid.Rows(3).Cells(ValoreColonna).Style.BackColor = FormAndControlModule.GetNETColorFromInt(FormController.ActiveControl.CustomValueForecolor)
+                                                    _appearanceGrid.Rows(3).Cells(_valueColumn).Style.BackColor = FormAndControlModule.GetNETColorFromInt(FormController.ActiveControl.CustomValueForecolor)
                                                 Catch ex As Exception
                                                     CommonModuleAC.SuperDebugPrint(ex.Message)
                                                 End Try
@@ -261,7 +261,7 @@ Partial Public Class frmProperties
 
                                             If EnabledRow(_appearanceGrid, 5) Then
                                                 Try
-                                                    _appearanceGrid.Rows(5).Cells(ValoreColonna).Style.BackColor = FormAndControlModule.GetNETColorFromInt(FormController.ActiveControl.CustomValueBackcolor)
+                                                    _appearanceGrid.Rows(5).Cells(_valueColumn).Style.BackColor = FormAndControlModule.GetNETColorFromInt(FormController.ActiveControl.CustomValueBackcolor)
                                                 Catch ex As Exception
                                                     CommonModuleAC.SuperDebugPrint(ex.Message)
                                                 End Try
@@ -270,7 +270,7 @@ Partial Public Class frmProperties
 
                                             If EnabledRow(_appearanceGrid, 7) Then
                                                 Try
-                                                    _appearanceGrid.Rows(7).Cells(ValoreColonna).Style.BackColor = FormAndControlModule.GetNETColorFromInt(FormController.ActiveControl.CustomTitleForeColor)
+                                                    _appearanceGrid.Rows(7).Cells(_valueColumn).Style.BackColor = FormAndControlModule.GetNETColorFromInt(FormController.ActiveControl.CustomTitleForeColor)
                                                 Catch ex As Exception
                                                     CommonModuleAC.SuperDebugPrint(ex.Message)
                                                 End Try
@@ -279,7 +279,7 @@ Partial Public Class frmProperties
 
                                             If EnabledRow(_appearanceGrid, 9) Then
                                                 Try
-                                                    _appearanceGrid.Rows(9).Cells(ValoreColonna).Style.BackColor = FormAndControlModule.GetNETColorFromInt(FormController.ActiveControl.CustomTitleBackColor)
+                                                    _appearanceGrid.Rows(9).Cells(_valueColumn).Style.BackColor = FormAndControlModule.GetNETColorFromInt(FormController.ActiveControl.CustomTitleBackColor)
                                                 Catch ex As Exception
                                                     CommonModuleAC.SuperDebugPrint(ex.Message)
                                                 End Try
@@ -355,15 +355,15 @@ Partial Public Class frmProperties
 
                                         ' Row 0 always shows the device base file name without its
                                         ' extension.
-                                        _mainGrid.Rows(0).Cells(ValoreColonna).Value = IO.Path.GetFileNameWithoutExtension(FormController.ActiveControl.DbMisBase_get())
+                                        _mainGrid.Rows(0).Cells(_valueColumn).Value = IO.Path.GetFileNameWithoutExtension(FormController.ActiveControl.DbMisBase_get())
 
                                         If MelriZaCommonModule.CurrentConfig.AddressType Then
                                             ' Custom address and size or custom title
                                             If Riga = 3 Then
                                                 ' Value and Tag both hold the title, so the next row
                                                 ' 3 click reads the same text.
-                                                _mainGrid.Rows(3).Cells(ValoreColonna).Value = FormController.ActiveControl.CustomTitle
-                                                _mainGrid.Rows(3).Cells(ValoreColonna).Tag = FormController.ActiveControl.CustomTitle
+                                                _mainGrid.Rows(3).Cells(_valueColumn).Value = FormController.ActiveControl.CustomTitle
+                                                _mainGrid.Rows(3).Cells(_valueColumn).Tag = FormController.ActiveControl.CustomTitle
                                             Else
 
                                                 Dim PostFixThing As String = ""
@@ -375,8 +375,8 @@ Partial Public Class frmProperties
                                                     PostFixThing = " [" & Trim(Str(FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex)) & "]"
                                                 End If
 
-                                                _mainGrid.Rows(1).Cells(ValoreColonna).Value = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName & PostFixThing
-                                                _mainGrid.Rows(1).Cells(ValoreColonna).Tag = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
+                                                _mainGrid.Rows(1).Cells(_valueColumn).Value = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName & PostFixThing
+                                                _mainGrid.Rows(1).Cells(_valueColumn).Tag = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
 
                                             End If
                                         End If
@@ -401,15 +401,15 @@ Partial Public Class frmProperties
                                     ' The Tag of row 1 holds the Font object itself, while the
                                     ' Value holds its text form, which is updated only when the
                                     ' user confirms.
-                                    GetFontDialog().Font = _appearanceGrid.Rows(1).Cells(ValoreColonna).Tag
+                                    GetFontDialog().Font = _appearanceGrid.Rows(1).Cells(_valueColumn).Tag
                                     GetFontDialog().FontMustExist = True
 
                                     Dim myfroz As Boolean = AppContext.AppContext.Frozen
                                     AppContext.AppContext.Frozen = True
                                     If GetFontDialog().ShowDialog(Me) = DialogResult.OK Then
                                         FormController.ColumnVisibility(1) = False
-                                        _appearanceGrid.Rows(1).Cells(ValoreColonna).Tag = GetFontDialog().Font
-                                        _appearanceGrid.Rows(1).Cells(ValoreColonna).Value = FontModule.StringaFonte(GetFontDialog().Font)
+                                        _appearanceGrid.Rows(1).Cells(_valueColumn).Tag = GetFontDialog().Font
+                                        _appearanceGrid.Rows(1).Cells(_valueColumn).Value = FontModule.StringaFonte(GetFontDialog().Font)
                                         Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
                                     End If
                                     AppContext.AppContext.Frozen = myfroz
@@ -421,7 +421,7 @@ Partial Public Class frmProperties
                                         ' The dialog opens on the colour currently shown in the
                                         ' cell. The cell back colour is the stored value that the
                                         ' control is updated from.
-                                        GetColorDialog().Color = _appearanceGrid.Rows(3).Cells(ValoreColonna).Style.BackColor
+                                        GetColorDialog().Color = _appearanceGrid.Rows(3).Cells(_valueColumn).Style.BackColor
                                         GetColorDialog().SolidColorOnly = True
 
                                         Dim myfroz As Boolean = AppContext.AppContext.Frozen
@@ -429,7 +429,7 @@ Partial Public Class frmProperties
 
                                         If GetColorDialog().ShowDialog(Me) = DialogResult.OK Then
                                             FormController.ColumnVisibility(3) = False
-                                            _appearanceGrid.Rows(3).Cells(ValoreColonna).Style.BackColor = GetColorDialog().Color
+                                            _appearanceGrid.Rows(3).Cells(_valueColumn).Style.BackColor = GetColorDialog().Color
                                             Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
                                         End If
 
@@ -439,7 +439,7 @@ Partial Public Class frmProperties
 
                                 Case 5
                                     If Not FormController.ActiveControl.AlignToDB Then
-                                        GetColorDialog().Color = _appearanceGrid.Rows(5).Cells(ValoreColonna).Style.BackColor
+                                        GetColorDialog().Color = _appearanceGrid.Rows(5).Cells(_valueColumn).Style.BackColor
                                         GetColorDialog().SolidColorOnly = True
 
                                         Dim myfroz As Boolean = AppContext.AppContext.Frozen
@@ -447,7 +447,7 @@ Partial Public Class frmProperties
 
                                         If GetColorDialog().ShowDialog(Me) = DialogResult.OK Then
                                             FormController.ColumnVisibility(5) = False
-                                            _appearanceGrid.Rows(5).Cells(ValoreColonna).Style.BackColor = GetColorDialog().Color
+                                            _appearanceGrid.Rows(5).Cells(_valueColumn).Style.BackColor = GetColorDialog().Color
                                             Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
                                         End If
                                         AppContext.AppContext.Frozen = myfroz
@@ -456,14 +456,14 @@ Partial Public Class frmProperties
 
                                 Case 7
                                     If Not FormController.ActiveControl.AlignToDB Then
-                                        GetColorDialog().Color = _appearanceGrid.Rows(7).Cells(ValoreColonna).Style.BackColor
+                                        GetColorDialog().Color = _appearanceGrid.Rows(7).Cells(_valueColumn).Style.BackColor
                                         GetColorDialog().SolidColorOnly = True
 
                                         Dim myfroz As Boolean = AppContext.AppContext.Frozen
                                         AppContext.AppContext.Frozen = True
                                         If GetColorDialog().ShowDialog(Me) = DialogResult.OK Then
                                             FormController.ColumnVisibility(7) = False
-                                            _appearanceGrid.Rows(7).Cells(ValoreColonna).Style.BackColor = GetColorDialog().Color
+                                            _appearanceGrid.Rows(7).Cells(_valueColumn).Style.BackColor = GetColorDialog().Color
                                             Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
                                         End If
                                         AppContext.AppContext.Frozen = myfroz
@@ -471,14 +471,14 @@ Partial Public Class frmProperties
 
                                 Case 9
                                     If Not FormController.ActiveControl.AlignToDB Then
-                                        GetColorDialog().Color = _appearanceGrid.Rows(9).Cells(ValoreColonna).Style.BackColor
+                                        GetColorDialog().Color = _appearanceGrid.Rows(9).Cells(_valueColumn).Style.BackColor
                                         GetColorDialog().SolidColorOnly = True
 
                                         Dim myfroz As Boolean = AppContext.AppContext.Frozen
                                         AppContext.AppContext.Frozen = True
                                         If GetColorDialog().ShowDialog(Me) = DialogResult.OK Then
                                             FormController.ColumnVisibility(9) = False
-                                            _appearanceGrid.Rows(9).Cells(ValoreColonna).Style.BackColor = GetColorDialog().Color
+                                            _appearanceGrid.Rows(9).Cells(_valueColumn).Style.BackColor = GetColorDialog().Color
                                             Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
                                         End If
                                         AppContext.AppContext.Frozen = myfroz
@@ -522,7 +522,7 @@ Partial Public Class frmProperties
 
                                             If AltrofrmDescriptorType.ShowDialog(Me) = DialogResult.OK Then
 
-                                                PotGrid.Rows(12).Cells(ValoreColonna).Value = AltrofrmDescriptorType.DescriptorName
+                                                PotGrid.Rows(12).Cells(_valueColumn).Value = AltrofrmDescriptorType.DescriptorName
 
                                                 Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
                                                 ' A new descriptor changes the correction settings,
@@ -568,7 +568,7 @@ Partial Public Class frmProperties
                                         ' The hue is stored on the control first, and the cell
                                         ' then shows the stored value.
                                         FormController.ActiveControl.CommandHue = fchrom.Hue
-                                        PulsantiGrid.Rows(6).Cells(ValoreColonna).Value = FormController.ActiveControl.CommandHue
+                                        PulsantiGrid.Rows(6).Cells(_valueColumn).Value = FormController.ActiveControl.CommandHue
                                         Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
                                     End If
                                     AppContext.AppContext.Frozen = oldfroz

@@ -17,7 +17,7 @@ Partial Public Class frmProperties
     ''' <summary>
     ''' Builds one tab page holding a property grid for each flag that is True. synchroFlag adds no
     ''' page; it only decides whether row 2 of the main grid is shown. In every grid, property
-    ''' labels are row headers, values sit in the ciValCol column and "..." buttons in the
+    ''' labels are row headers, values sit in the _valueColumn column and "..." buttons in the
     ''' _defaultMode column. Most rows start hidden, and this method shows only the rows it sets
     ''' Visible = True or, for row 2 of the main grid, synchroFlag.
     ''' </summary>
@@ -51,7 +51,7 @@ Partial Public Class frmProperties
             _mainGrid.Columns.Clear()
             _mainGrid.Columns.Add("PropertyM", Trim(AppContext.LoadPhrase("frmProp", "COL_PROP", Nothing)))
             _mainGrid.Columns.Add("ButtM", "")
-            ' _defaultMode and ciValCol are used as column indices throughout this method. Both
+            ' _defaultMode and _valueColumn are used as column indices throughout this method. Both
             ' must refer to one of the two columns added here.
             _mainGrid.Columns(_defaultMode).Width = 30
 
@@ -69,7 +69,7 @@ Partial Public Class frmProperties
             _mainGrid.Rows.Item(0).HeaderCell.Style.Font = stile
             _mainGrid.Rows.Item(0).DefaultCellStyle.Font = stile
             _mainGrid.Rows.Item(0).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT70", Nothing))
-            _mainGrid.Rows.Item(0).Cells(ciValCol).ReadOnly = True
+            _mainGrid.Rows.Item(0).Cells(_valueColumn).ReadOnly = True
             _mainGrid.Rows.Item(0).Visible = False
 
             Dim bottcham As New DataGridViewButtonCell
@@ -83,7 +83,7 @@ Partial Public Class frmProperties
             _mainGrid.Rows.Item(1).HeaderCell.Style.Font = stile
             _mainGrid.Rows.Item(1).DefaultCellStyle.Font = stile
             _mainGrid.Rows.Item(1).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT71", Nothing))
-            _mainGrid.Rows.Item(1).Cells(ciValCol).ReadOnly = True
+            _mainGrid.Rows.Item(1).Cells(_valueColumn).ReadOnly = True
             _mainGrid.Rows.Item(1).Visible = False
 
             ' A new button cell is made for each row because a cell object that already belongs to
@@ -101,17 +101,17 @@ Partial Public Class frmProperties
             ' The only main-grid row whose visibility comes from a parameter.
             _mainGrid.Rows.Item(2).Visible = synchroFlag
             Dim chkGuiSynchroEnCell As New DataGridViewCheckBoxCell
-            _mainGrid.Rows.Item(2).Cells(ciValCol) = chkGuiSynchroEnCell
+            _mainGrid.Rows.Item(2).Cells(_valueColumn) = chkGuiSynchroEnCell
             ' ReadOnly is set after the checkbox cell is assigned because it is state of the cell
             ' object itself. Anything set on the cell being replaced is lost with that cell, and
             ' the same holds for its Style.
-            _mainGrid.Rows.Item(2).Cells(ciValCol).ReadOnly = False
+            _mainGrid.Rows.Item(2).Cells(_valueColumn).ReadOnly = False
 
 
             'abil msg On button
             _mainGrid.Rows.Item(3).HeaderCell.Style.Font = stile
             _mainGrid.Rows.Item(3).DefaultCellStyle.Font = stile
-            _mainGrid.Rows.Item(3).Cells(ciValCol).ReadOnly = False
+            _mainGrid.Rows.Item(3).Cells(_valueColumn).ReadOnly = False
             _mainGrid.Rows.Item(3).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT72", Nothing))
             _mainGrid.Rows.Item(3).Visible = False
 
@@ -124,7 +124,7 @@ Partial Public Class frmProperties
             'num of samples per read
             _mainGrid.Rows.Item(4).HeaderCell.Style.Font = stile
             _mainGrid.Rows.Item(4).DefaultCellStyle.Font = stile
-            _mainGrid.Rows.Item(4).Cells(ciValCol).ReadOnly = False
+            _mainGrid.Rows.Item(4).Cells(_valueColumn).ReadOnly = False
             _mainGrid.Rows.Item(4).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT73", Nothing))
 
             Dim Samples As New DataGridViewComboBoxCell
@@ -136,20 +136,20 @@ Partial Public Class frmProperties
             ' A combo cell's Value must equal one of its items or the grid raises DataError when
             ' it formats the cell. Taking the value from Items(0) keeps it inside the list.
             Samples.Value = Samples.Items(0).ToString
-            _mainGrid.Rows.Item(4).Cells(ciValCol) = Samples
+            _mainGrid.Rows.Item(4).Cells(_valueColumn) = Samples
             _mainGrid.Rows.Item(4).Visible = False
 
             'num of reads pero sec
             _mainGrid.Rows.Item(5).HeaderCell.Style.Font = stile
             _mainGrid.Rows.Item(5).DefaultCellStyle.Font = stile
-            _mainGrid.Rows.Item(5).Cells(ciValCol).ReadOnly = False
+            _mainGrid.Rows.Item(5).Cells(_valueColumn).ReadOnly = False
             _mainGrid.Rows.Item(5).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT74", Nothing))
             _mainGrid.Rows.Item(5).Visible = False
 
 
             _mainGrid.Rows.Item(6).HeaderCell.Style.Font = stile
             _mainGrid.Rows.Item(6).DefaultCellStyle.Font = stile
-            _mainGrid.Rows.Item(6).Cells(ciValCol).ReadOnly = False
+            _mainGrid.Rows.Item(6).Cells(_valueColumn).ReadOnly = False
 
             _mainGrid.Rows.Item(6).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT75", Nothing))
 
@@ -160,35 +160,35 @@ Partial Public Class frmProperties
                 Samples2.Items.Add(Trim(Str(2 ^ index)))
             Next
             Samples2.Value = Samples2.Items(0).ToString
-            _mainGrid.Rows.Item(6).Cells(ciValCol) = Samples2
+            _mainGrid.Rows.Item(6).Cells(_valueColumn) = Samples2
             _mainGrid.Rows.Item(6).Visible = False
 
             'strumento
             _mainGrid.Rows.Item(7).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT76", Nothing))
-            _mainGrid.Rows.Item(7).Cells(ciValCol).ReadOnly = True
+            _mainGrid.Rows.Item(7).Cells(_valueColumn).ReadOnly = True
             ' Read-only display rows get the row-header back color so they read as labels rather
             ' than inputs.
-            _mainGrid.Rows.Item(7).Cells(ciValCol).Style.BackColor = _mainGrid.RowHeadersDefaultCellStyle.BackColor
+            _mainGrid.Rows.Item(7).Cells(_valueColumn).Style.BackColor = _mainGrid.RowHeadersDefaultCellStyle.BackColor
             _mainGrid.Rows.Item(7).Visible = False
 
             'Scala Drive associato
             _mainGrid.Rows.Item(8).HeaderCell.Style.Font = stile
             _mainGrid.Rows.Item(8).DefaultCellStyle.Font = stile
             _mainGrid.Rows.Item(8).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT77", Nothing))
-            _mainGrid.Rows.Item(8).Cells(ciValCol).ReadOnly = False
+            _mainGrid.Rows.Item(8).Cells(_valueColumn).ReadOnly = False
             _mainGrid.Rows.Item(8).Visible = False
 
             'porta associata
             _mainGrid.Rows.Item(9).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT78", Nothing))
-            _mainGrid.Rows.Item(9).Cells(ciValCol).ReadOnly = True
-            _mainGrid.Rows.Item(9).Cells(ciValCol).Style.BackColor = _mainGrid.RowHeadersDefaultCellStyle.BackColor
+            _mainGrid.Rows.Item(9).Cells(_valueColumn).ReadOnly = True
+            _mainGrid.Rows.Item(9).Cells(_valueColumn).Style.BackColor = _mainGrid.RowHeadersDefaultCellStyle.BackColor
             _mainGrid.Rows.Item(9).Visible = False
 
             'Settling time
             _mainGrid.Rows.Item(10).HeaderCell.Style.Font = stile
             _mainGrid.Rows.Item(10).DefaultCellStyle.Font = stile
             _mainGrid.Rows.Item(10).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT79", Nothing))
-            _mainGrid.Rows.Item(10).Cells(ciValCol).ReadOnly = False
+            _mainGrid.Rows.Item(10).Cells(_valueColumn).ReadOnly = False
             _mainGrid.Rows.Item(10).Visible = False
 
             If indice > -1 Then
@@ -233,29 +233,29 @@ Partial Public Class frmProperties
             _scalingGrid.Rows.Item(0).HeaderCell.Style.Font = stile
             _scalingGrid.Rows.Item(0).DefaultCellStyle.Font = stile
             _scalingGrid.Rows.Item(0).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT129", Nothing))
-            _scalingGrid.Rows.Item(0).Cells(ciValCol).ReadOnly = False
+            _scalingGrid.Rows.Item(0).Cells(_valueColumn).ReadOnly = False
             _scalingGrid.Rows.Item(0).Visible = False
 
             'base 
             _scalingGrid.Rows.Item(1).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT80", Nothing))
-            _scalingGrid.Rows.Item(1).Cells(ciValCol).ReadOnly = True
-            _scalingGrid.Rows.Item(1).Cells(ciValCol).Style.BackColor = _scalingGrid.RowHeadersDefaultCellStyle.BackColor
+            _scalingGrid.Rows.Item(1).Cells(_valueColumn).ReadOnly = True
+            _scalingGrid.Rows.Item(1).Cells(_valueColumn).Style.BackColor = _scalingGrid.RowHeadersDefaultCellStyle.BackColor
             _scalingGrid.Rows.Item(1).Visible = False
 
             'Misura minima
             _scalingGrid.Rows.Item(3).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT81", Nothing))
-            _scalingGrid.Rows.Item(3).Cells(ciValCol).ReadOnly = True
-            _scalingGrid.Rows.Item(3).Cells(ciValCol).Style.BackColor = _scalingGrid.RowHeadersDefaultCellStyle.BackColor
+            _scalingGrid.Rows.Item(3).Cells(_valueColumn).ReadOnly = True
+            _scalingGrid.Rows.Item(3).Cells(_valueColumn).Style.BackColor = _scalingGrid.RowHeadersDefaultCellStyle.BackColor
             _scalingGrid.Rows.Item(3).Visible = False
 
             _scalingGrid.Rows.Item(5).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT82", Nothing))
-            _scalingGrid.Rows.Item(5).Cells(ciValCol).ReadOnly = True
-            _scalingGrid.Rows.Item(5).Cells(ciValCol).Style.BackColor = _scalingGrid.RowHeadersDefaultCellStyle.BackColor
+            _scalingGrid.Rows.Item(5).Cells(_valueColumn).ReadOnly = True
+            _scalingGrid.Rows.Item(5).Cells(_valueColumn).Style.BackColor = _scalingGrid.RowHeadersDefaultCellStyle.BackColor
             _scalingGrid.Rows.Item(5).Visible = False
 
             _scalingGrid.Rows.Item(7).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT83", Nothing))
-            _scalingGrid.Rows.Item(7).Cells(ciValCol).ReadOnly = True
-            _scalingGrid.Rows.Item(7).Cells(ciValCol).Style.BackColor = _scalingGrid.RowHeadersDefaultCellStyle.BackColor
+            _scalingGrid.Rows.Item(7).Cells(_valueColumn).ReadOnly = True
+            _scalingGrid.Rows.Item(7).Cells(_valueColumn).Style.BackColor = _scalingGrid.RowHeadersDefaultCellStyle.BackColor
             _scalingGrid.Rows.Item(7).Visible = False
 
 
@@ -269,47 +269,47 @@ Partial Public Class frmProperties
             ConvFactorsA.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LISTCONVDTB4", Nothing)))
             ConvFactorsA.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LISTCONVDTB5", Nothing)))
             ConvFactorsA.Value = ConvFactorsA.Items(0).ToString
-            _scalingGrid.Rows.Item(9).Cells(ciValCol) = ConvFactorsA
-            _scalingGrid.Rows.Item(9).Cells(ciValCol).ReadOnly = True
+            _scalingGrid.Rows.Item(9).Cells(_valueColumn) = ConvFactorsA
+            _scalingGrid.Rows.Item(9).Cells(_valueColumn).ReadOnly = True
             _scalingGrid.Rows.Item(9).Visible = False
 
             _scalingGrid.Rows.Item(11).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT90", Nothing))
-            _scalingGrid.Rows.Item(11).Cells(ciValCol).ReadOnly = True
-            _scalingGrid.Rows.Item(11).Cells(ciValCol).Style.BackColor = _scalingGrid.RowHeadersDefaultCellStyle.BackColor
+            _scalingGrid.Rows.Item(11).Cells(_valueColumn).ReadOnly = True
+            _scalingGrid.Rows.Item(11).Cells(_valueColumn).Style.BackColor = _scalingGrid.RowHeadersDefaultCellStyle.BackColor
             _scalingGrid.Rows.Item(11).Visible = False
 
             'Fattore di conversione sottoinsieme B
             _scalingGrid.Rows.Item(13).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT92", Nothing))
-            _scalingGrid.Rows.Item(13).Cells(ciValCol).ReadOnly = True
-            _scalingGrid.Rows.Item(13).Cells(ciValCol).Style.BackColor = _scalingGrid.RowHeadersDefaultCellStyle.BackColor
+            _scalingGrid.Rows.Item(13).Cells(_valueColumn).ReadOnly = True
+            _scalingGrid.Rows.Item(13).Cells(_valueColumn).Style.BackColor = _scalingGrid.RowHeadersDefaultCellStyle.BackColor
             _scalingGrid.Rows.Item(13).Visible = False
 
             'penson threshold
             _scalingGrid.Rows.Item(2).HeaderCell.Style.Font = stile
             _scalingGrid.Rows.Item(2).DefaultCellStyle.Font = stile
             _scalingGrid.Rows.Item(2).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT85", Nothing))
-            _scalingGrid.Rows.Item(2).Cells(ciValCol).ReadOnly = False
+            _scalingGrid.Rows.Item(2).Cells(_valueColumn).ReadOnly = False
             _scalingGrid.Rows.Item(2).Visible = False
 
             'penson offset
             _scalingGrid.Rows.Item(4).HeaderCell.Style.Font = stile
             _scalingGrid.Rows.Item(4).DefaultCellStyle.Font = stile
             _scalingGrid.Rows.Item(4).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT86", Nothing))
-            _scalingGrid.Rows.Item(4).Cells(ciValCol).ReadOnly = False
+            _scalingGrid.Rows.Item(4).Cells(_valueColumn).ReadOnly = False
             _scalingGrid.Rows.Item(4).Visible = False
 
             'text power exp
             _scalingGrid.Rows.Item(6).HeaderCell.Style.Font = stile
             _scalingGrid.Rows.Item(6).DefaultCellStyle.Font = stile
             _scalingGrid.Rows.Item(6).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT87", Nothing))
-            _scalingGrid.Rows.Item(6).Cells(ciValCol).ReadOnly = False
+            _scalingGrid.Rows.Item(6).Cells(_valueColumn).ReadOnly = False
             _scalingGrid.Rows.Item(6).Visible = False
 
             'text multiplication factor
             _scalingGrid.Rows.Item(8).HeaderCell.Style.Font = stile
             _scalingGrid.Rows.Item(8).DefaultCellStyle.Font = stile
             _scalingGrid.Rows.Item(8).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT88", Nothing))
-            _scalingGrid.Rows.Item(8).Cells(ciValCol).ReadOnly = False
+            _scalingGrid.Rows.Item(8).Cells(_valueColumn).ReadOnly = False
             _scalingGrid.Rows.Item(8).Visible = False
 
             _scalingGrid.Rows.Item(10).HeaderCell.Style.Font = stile
@@ -324,8 +324,8 @@ Partial Public Class frmProperties
             Conv2.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LISTCONV4", Nothing)))
             Conv2.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LISTCONV5", Nothing)))
             Conv2.Value = Conv2.Items(0).ToString
-            _scalingGrid.Rows.Item(10).Cells(ciValCol) = Conv2
-            _scalingGrid.Rows.Item(10).Cells(ciValCol).ReadOnly = False
+            _scalingGrid.Rows.Item(10).Cells(_valueColumn) = Conv2
+            _scalingGrid.Rows.Item(10).Cells(_valueColumn).ReadOnly = False
             _scalingGrid.Rows.Item(10).Visible = False
 
 
@@ -333,7 +333,7 @@ Partial Public Class frmProperties
             _scalingGrid.Rows.Item(12).HeaderCell.Style.Font = stile
             _scalingGrid.Rows.Item(12).DefaultCellStyle.Font = stile
             _scalingGrid.Rows.Item(12).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT91", Nothing))
-            _scalingGrid.Rows.Item(12).Cells(ciValCol).ReadOnly = False
+            _scalingGrid.Rows.Item(12).Cells(_valueColumn).ReadOnly = False
             _scalingGrid.Rows.Item(12).Visible = False
 
             'text formato subset B
@@ -341,7 +341,7 @@ Partial Public Class frmProperties
             _scalingGrid.Rows.Item(14).DefaultCellStyle.Font = stile
             _scalingGrid.Rows.Item(14).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT93", Nothing))
 
-            _scalingGrid.Rows.Item(14).Cells(ciValCol).ReadOnly = False
+            _scalingGrid.Rows.Item(14).Cells(_valueColumn).ReadOnly = False
             _scalingGrid.Rows.Item(14).Visible = False
 
 
@@ -351,8 +351,8 @@ Partial Public Class frmProperties
             _scalingGrid.Rows.Item(15).DefaultCellStyle.Font = stile
             _scalingGrid.Rows.Item(15).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT94", Nothing))
             Dim chkEnCell As New DataGridViewCheckBoxCell
-            _scalingGrid.Rows.Item(15).Cells(ciValCol) = chkEnCell
-            _scalingGrid.Rows.Item(15).Cells(ciValCol).ReadOnly = False
+            _scalingGrid.Rows.Item(15).Cells(_valueColumn) = chkEnCell
+            _scalingGrid.Rows.Item(15).Cells(_valueColumn).ReadOnly = False
             _scalingGrid.Rows.Item(15).Visible = False
 
 
@@ -392,63 +392,63 @@ Partial Public Class frmProperties
 
             'text  font dim
             _appearanceGrid.Rows.Item(0).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT95", Nothing))
-            _appearanceGrid.Rows.Item(0).Cells(ciValCol).ReadOnly = True
+            _appearanceGrid.Rows.Item(0).Cells(_valueColumn).ReadOnly = True
             _appearanceGrid.Rows.Item(0).Visible = False
 
             'graph area color
             _appearanceGrid.Rows.Item(2).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT96", Nothing))
-            _appearanceGrid.Rows.Item(2).Cells(ciValCol).ReadOnly = True
-            _appearanceGrid.Rows.Item(2).Cells(ciValCol).Style.BackColor = _appearanceGrid.RowHeadersDefaultCellStyle.BackColor
+            _appearanceGrid.Rows.Item(2).Cells(_valueColumn).ReadOnly = True
+            _appearanceGrid.Rows.Item(2).Cells(_valueColumn).Style.BackColor = _appearanceGrid.RowHeadersDefaultCellStyle.BackColor
             _appearanceGrid.Rows.Item(2).Visible = False
 
             'grid visibility
             _appearanceGrid.Rows.Item(4).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT97", Nothing))
-            _appearanceGrid.Rows.Item(4).Cells(ciValCol).ReadOnly = True
-            _appearanceGrid.Rows.Item(4).Cells(ciValCol).Style.BackColor = _appearanceGrid.RowHeadersDefaultCellStyle.BackColor
+            _appearanceGrid.Rows.Item(4).Cells(_valueColumn).ReadOnly = True
+            _appearanceGrid.Rows.Item(4).Cells(_valueColumn).Style.BackColor = _appearanceGrid.RowHeadersDefaultCellStyle.BackColor
             _appearanceGrid.Rows.Item(4).Visible = False
 
             ' background color
             _appearanceGrid.Rows.Item(6).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT98", Nothing))
-            _appearanceGrid.Rows.Item(6).Cells(ciValCol).ReadOnly = True
-            _appearanceGrid.Rows.Item(6).Cells(ciValCol).Style.BackColor = _appearanceGrid.RowHeadersDefaultCellStyle.BackColor
+            _appearanceGrid.Rows.Item(6).Cells(_valueColumn).ReadOnly = True
+            _appearanceGrid.Rows.Item(6).Cells(_valueColumn).Style.BackColor = _appearanceGrid.RowHeadersDefaultCellStyle.BackColor
             _appearanceGrid.Rows.Item(6).Visible = False
 
 
             ' bkg visibility
             _appearanceGrid.Rows.Item(8).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT99", Nothing))
-            _appearanceGrid.Rows.Item(8).Cells(ciValCol).ReadOnly = True
-            _appearanceGrid.Rows.Item(8).Cells(ciValCol).Style.BackColor = _appearanceGrid.RowHeadersDefaultCellStyle.BackColor
+            _appearanceGrid.Rows.Item(8).Cells(_valueColumn).ReadOnly = True
+            _appearanceGrid.Rows.Item(8).Cells(_valueColumn).Style.BackColor = _appearanceGrid.RowHeadersDefaultCellStyle.BackColor
             _appearanceGrid.Rows.Item(8).Visible = False
 
             ' border visibility
             _appearanceGrid.Rows.Item(10).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT100", Nothing))
-            _appearanceGrid.Rows.Item(10).Cells(ciValCol).ReadOnly = True
+            _appearanceGrid.Rows.Item(10).Cells(_valueColumn).ReadOnly = True
             Dim chkBorderEn As New DataGridViewComboBoxCell
             chkBorderEn.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "CHK3", Nothing)))
             chkBorderEn.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "CHK4", Nothing)))
             ' The default is Items(1), the CHK4 text, not the first entry.
             chkBorderEn.Value = chkBorderEn.Items(1).ToString
-            _appearanceGrid.Rows.Item(10).Cells(ciValCol) = chkBorderEn
+            _appearanceGrid.Rows.Item(10).Cells(_valueColumn) = chkBorderEn
             _appearanceGrid.Rows.Item(10).Visible = False
 
             ' background visibility
 
             _appearanceGrid.Rows.Item(12).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT101", Nothing))
-            _appearanceGrid.Rows.Item(12).Cells(ciValCol).ReadOnly = True
-            _appearanceGrid.Rows.Item(12).Cells(ciValCol).Style.BackColor = _appearanceGrid.RowHeadersDefaultCellStyle.BackColor
+            _appearanceGrid.Rows.Item(12).Cells(_valueColumn).ReadOnly = True
+            _appearanceGrid.Rows.Item(12).Cells(_valueColumn).Style.BackColor = _appearanceGrid.RowHeadersDefaultCellStyle.BackColor
             Dim chkBkgEn As New DataGridViewComboBoxCell
             chkBkgEn.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "CHK5", Nothing)))
             chkBkgEn.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "CHK6", Nothing)))
             ' The default is Items(1), the CHK6 text.
             chkBkgEn.Value = chkBkgEn.Items(1).ToString
-            _appearanceGrid.Rows.Item(12).Cells(ciValCol) = chkBkgEn
+            _appearanceGrid.Rows.Item(12).Cells(_valueColumn) = chkBkgEn
             _appearanceGrid.Rows.Item(12).Visible = False
 
             'text color
             _appearanceGrid.Rows.Item(1).HeaderCell.Style.Font = stile
             _appearanceGrid.Rows.Item(1).DefaultCellStyle.Font = stile
             _appearanceGrid.Rows.Item(1).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT102", Nothing))
-            _appearanceGrid.Rows.Item(1).Cells(ciValCol).ReadOnly = True
+            _appearanceGrid.Rows.Item(1).Cells(_valueColumn).ReadOnly = True
             _appearanceGrid.Rows.Item(1).Visible = False
 
             Dim bottchamL As New DataGridViewButtonCell
@@ -460,7 +460,7 @@ Partial Public Class frmProperties
             _appearanceGrid.Rows.Item(3).HeaderCell.Style.Font = stile
             _appearanceGrid.Rows.Item(3).DefaultCellStyle.Font = stile
             _appearanceGrid.Rows.Item(3).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT103", Nothing))
-            _appearanceGrid.Rows.Item(3).Cells(ciValCol).ReadOnly = True
+            _appearanceGrid.Rows.Item(3).Cells(_valueColumn).ReadOnly = True
             _appearanceGrid.Rows.Item(3).Visible = False
 
             bottchamL = New DataGridViewButtonCell
@@ -473,7 +473,7 @@ Partial Public Class frmProperties
             _appearanceGrid.Rows.Item(5).HeaderCell.Style.Font = stile
             _appearanceGrid.Rows.Item(5).DefaultCellStyle.Font = stile
             _appearanceGrid.Rows.Item(5).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT104", Nothing))
-            _appearanceGrid.Rows.Item(5).Cells(ciValCol).ReadOnly = True
+            _appearanceGrid.Rows.Item(5).Cells(_valueColumn).ReadOnly = True
             _appearanceGrid.Rows.Item(5).Visible = False
 
             bottchamL = New DataGridViewButtonCell
@@ -485,7 +485,7 @@ Partial Public Class frmProperties
             _appearanceGrid.Rows.Item(7).HeaderCell.Style.Font = stile
             _appearanceGrid.Rows.Item(7).DefaultCellStyle.Font = stile
             _appearanceGrid.Rows.Item(7).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT105", Nothing))
-            _appearanceGrid.Rows.Item(7).Cells(ciValCol).ReadOnly = True
+            _appearanceGrid.Rows.Item(7).Cells(_valueColumn).ReadOnly = True
             _appearanceGrid.Rows.Item(7).Visible = False
 
             bottchamL = New DataGridViewButtonCell
@@ -497,7 +497,7 @@ Partial Public Class frmProperties
             _appearanceGrid.Rows.Item(9).HeaderCell.Style.Font = stile
             _appearanceGrid.Rows.Item(9).DefaultCellStyle.Font = stile
             _appearanceGrid.Rows.Item(9).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT106", Nothing))
-            _appearanceGrid.Rows.Item(9).Cells(ciValCol).ReadOnly = True
+            _appearanceGrid.Rows.Item(9).Cells(_valueColumn).ReadOnly = True
             _appearanceGrid.Rows.Item(9).Visible = False
 
             bottchamL = New DataGridViewButtonCell
@@ -514,8 +514,8 @@ Partial Public Class frmProperties
             chkGraphBkgEn.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "CHK4", Nothing)))
             ' Same CHK3/CHK4 list as row 10, defaulting to the CHK4 text.
             chkGraphBkgEn.Value = chkGraphBkgEn.Items(1).ToString
-            _appearanceGrid.Rows.Item(11).Cells(ciValCol) = chkGraphBkgEn
-            _appearanceGrid.Rows.Item(11).Cells(ciValCol).ReadOnly = False
+            _appearanceGrid.Rows.Item(11).Cells(_valueColumn) = chkGraphBkgEn
+            _appearanceGrid.Rows.Item(11).Cells(_valueColumn).ReadOnly = False
             _appearanceGrid.Rows.Item(11).Visible = False
 
             'Graio visibility
@@ -528,8 +528,8 @@ Partial Public Class frmProperties
             chkgren.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "CHK6", Nothing)))
             ' Same CHK5/CHK6 list as row 12, defaulting to the CHK6 text.
             chkgren.Value = chkgren.Items(1).ToString
-            _appearanceGrid.Rows.Item(13).Cells(ciValCol) = chkgren
-            _appearanceGrid.Rows.Item(13).Cells(ciValCol).ReadOnly = False
+            _appearanceGrid.Rows.Item(13).Cells(_valueColumn) = chkgren
+            _appearanceGrid.Rows.Item(13).Cells(_valueColumn).ReadOnly = False
             _appearanceGrid.Rows.Item(13).Visible = False
 
 
@@ -576,15 +576,15 @@ Partial Public Class frmProperties
             LEdColorChoice.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LED_BLUE", Nothing)))
             LEdColorChoice.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "LED_MAGENTA", Nothing)))
             LEdColorChoice.Value = LEdColorChoice.Items(0).ToString
-            _ledGrid.Rows.Item(0).Cells(ciValCol) = LEdColorChoice
-            _ledGrid.Rows.Item(0).Cells(ciValCol).ReadOnly = False
+            _ledGrid.Rows.Item(0).Cells(_valueColumn) = LEdColorChoice
+            _ledGrid.Rows.Item(0).Cells(_valueColumn).ReadOnly = False
             _ledGrid.Rows.Item(0).Visible = False
 
             'visibile
             _ledGrid.Rows.Item(8).HeaderCell.Style.Font = stile
             _ledGrid.Rows.Item(8).DefaultCellStyle.Font = stile
             _ledGrid.Rows.Item(8).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT130", Nothing))
-            _ledGrid.Rows.Item(8).Cells(ciValCol).ReadOnly = False
+            _ledGrid.Rows.Item(8).Cells(_valueColumn).ReadOnly = False
             _ledGrid.Rows.Item(8).Visible = False
 
             ' tipo allarme
@@ -598,8 +598,8 @@ Partial Public Class frmProperties
             AlarmType.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "ALARMBETWEEN3", Nothing)))
             AlarmType.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "ALARMBETWEEN4", Nothing)))
             AlarmType.Value = AlarmType.Items(0).ToString
-            _ledGrid.Rows.Item(1).Cells(ciValCol) = AlarmType
-            _ledGrid.Rows.Item(1).Cells(ciValCol).ReadOnly = False
+            _ledGrid.Rows.Item(1).Cells(_valueColumn) = AlarmType
+            _ledGrid.Rows.Item(1).Cells(_valueColumn).ReadOnly = False
             _ledGrid.Rows.Item(1).Visible = False
 
 
@@ -607,14 +607,14 @@ Partial Public Class frmProperties
             _ledGrid.Rows.Item(2).HeaderCell.Style.Font = stile
             _ledGrid.Rows.Item(2).DefaultCellStyle.Font = stile
             _ledGrid.Rows.Item(2).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT111", Nothing))
-            _ledGrid.Rows.Item(2).Cells(ciValCol).ReadOnly = False
+            _ledGrid.Rows.Item(2).Cells(_valueColumn).ReadOnly = False
             _ledGrid.Rows.Item(2).Visible = False
 
             'soglia 2
             _ledGrid.Rows.Item(3).HeaderCell.Style.Font = stile
             _ledGrid.Rows.Item(3).DefaultCellStyle.Font = stile
             _ledGrid.Rows.Item(3).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT112", Nothing))
-            _ledGrid.Rows.Item(3).Cells(ciValCol).ReadOnly = False
+            _ledGrid.Rows.Item(3).Cells(_valueColumn).ReadOnly = False
             _ledGrid.Rows.Item(3).Visible = False
 
             'Led visible
@@ -622,15 +622,15 @@ Partial Public Class frmProperties
             _ledGrid.Rows.Item(4).DefaultCellStyle.Font = stile
             _ledGrid.Rows.Item(4).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT125", Nothing))
             Dim chkLEDen As New DataGridViewCheckBoxCell
-            _ledGrid.Rows.Item(4).Cells(ciValCol) = chkLEDen
-            _ledGrid.Rows.Item(4).Cells(ciValCol).ReadOnly = False
+            _ledGrid.Rows.Item(4).Cells(_valueColumn) = chkLEDen
+            _ledGrid.Rows.Item(4).Cells(_valueColumn).ReadOnly = False
             _ledGrid.Rows.Item(4).Visible = False
 
             ' background off color
             _ledGrid.Rows.Item(5).HeaderCell.Style.Font = stile
             _ledGrid.Rows.Item(5).DefaultCellStyle.Font = stile
             _ledGrid.Rows.Item(5).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT113", Nothing))
-            _ledGrid.Rows.Item(5).Cells(ciValCol).ReadOnly = False
+            _ledGrid.Rows.Item(5).Cells(_valueColumn).ReadOnly = False
             _ledGrid.Rows.Item(5).Visible = False
 
             'Led Border
@@ -638,8 +638,8 @@ Partial Public Class frmProperties
             _ledGrid.Rows.Item(6).DefaultCellStyle.Font = stile
             _ledGrid.Rows.Item(6).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT126", Nothing))
             Dim chkLEDBorder As New DataGridViewCheckBoxCell
-            _ledGrid.Rows.Item(6).Cells(ciValCol) = chkLEDBorder
-            _ledGrid.Rows.Item(6).Cells(ciValCol).ReadOnly = False
+            _ledGrid.Rows.Item(6).Cells(_valueColumn) = chkLEDBorder
+            _ledGrid.Rows.Item(6).Cells(_valueColumn).ReadOnly = False
             _ledGrid.Rows.Item(6).Visible = False
 
             ' background on color
@@ -647,7 +647,7 @@ Partial Public Class frmProperties
             _ledGrid.Rows.Item(7).DefaultCellStyle.Font = stile
             _ledGrid.Rows.Item(7).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT128", Nothing))
 
-            _ledGrid.Rows.Item(7).Cells(ciValCol).ReadOnly = False
+            _ledGrid.Rows.Item(7).Cells(_valueColumn).ReadOnly = False
             _ledGrid.Rows.Item(7).Visible = False
 
             If indice > -1 Then
@@ -687,34 +687,34 @@ Partial Public Class frmProperties
             _limitsGrid.Rows.Item(0).DefaultCellStyle.Font = stile
 
             _limitsGrid.Rows.Item(0).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT140", Nothing))
-            _limitsGrid.Rows.Item(0).Cells(ciValCol).ReadOnly = False
+            _limitsGrid.Rows.Item(0).Cells(_valueColumn).ReadOnly = False
 
             _limitsGrid.Rows.Item(0).Visible = False
 
             ' numero ticks
             _limitsGrid.Rows.Item(5).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT155", Nothing))
-            _limitsGrid.Rows.Item(5).Cells(ciValCol).Style.BackColor = _limitsGrid.RowHeadersDefaultCellStyle.BackColor
-            _limitsGrid.Rows.Item(5).Cells(ciValCol).ReadOnly = True
+            _limitsGrid.Rows.Item(5).Cells(_valueColumn).Style.BackColor = _limitsGrid.RowHeadersDefaultCellStyle.BackColor
+            _limitsGrid.Rows.Item(5).Cells(_valueColumn).ReadOnly = True
             _limitsGrid.Rows.Item(5).Visible = False
 
             ' first label
             _limitsGrid.Rows.Item(6).HeaderCell.Style.Font = stile
             _limitsGrid.Rows.Item(6).DefaultCellStyle.Font = stile
             _limitsGrid.Rows.Item(6).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT156", Nothing))
-            _limitsGrid.Rows.Item(6).Cells(ciValCol).ReadOnly = False
+            _limitsGrid.Rows.Item(6).Cells(_valueColumn).ReadOnly = False
             _limitsGrid.Rows.Item(6).Visible = False
 
             ' value label
             _limitsGrid.Rows.Item(7).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT157", Nothing))
-            _limitsGrid.Rows.Item(7).Cells(ciValCol).Style.BackColor = _limitsGrid.RowHeadersDefaultCellStyle.BackColor
-            _limitsGrid.Rows.Item(7).Cells(ciValCol).ReadOnly = True
+            _limitsGrid.Rows.Item(7).Cells(_valueColumn).Style.BackColor = _limitsGrid.RowHeadersDefaultCellStyle.BackColor
+            _limitsGrid.Rows.Item(7).Cells(_valueColumn).ReadOnly = True
             _limitsGrid.Rows.Item(7).Visible = False
 
             ' interval label
             _limitsGrid.Rows.Item(8).HeaderCell.Style.Font = stile
             _limitsGrid.Rows.Item(8).DefaultCellStyle.Font = stile
             _limitsGrid.Rows.Item(8).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT158", Nothing))
-            _limitsGrid.Rows.Item(8).Cells(ciValCol).ReadOnly = False
+            _limitsGrid.Rows.Item(8).Cells(_valueColumn).ReadOnly = False
             _limitsGrid.Rows.Item(8).Visible = False
 
 
@@ -722,14 +722,14 @@ Partial Public Class frmProperties
             _limitsGrid.Rows.Item(1).HeaderCell.Style.Font = stile
             _limitsGrid.Rows.Item(1).DefaultCellStyle.Font = stile
             _limitsGrid.Rows.Item(1).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT141", Nothing))
-            _limitsGrid.Rows.Item(1).Cells(ciValCol).ReadOnly = False
+            _limitsGrid.Rows.Item(1).Cells(_valueColumn).ReadOnly = False
             _limitsGrid.Rows.Item(1).Visible = False
 
             ' bar's height
             _limitsGrid.Rows.Item(2).HeaderCell.Style.Font = stile
             _limitsGrid.Rows.Item(2).DefaultCellStyle.Font = stile
             _limitsGrid.Rows.Item(2).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT142", Nothing))
-            _limitsGrid.Rows.Item(2).Cells(ciValCol).ReadOnly = False
+            _limitsGrid.Rows.Item(2).Cells(_valueColumn).ReadOnly = False
             _limitsGrid.Rows.Item(2).Visible = False
 
 
@@ -737,7 +737,7 @@ Partial Public Class frmProperties
             _limitsGrid.Rows.Item(3).HeaderCell.Style.Font = stile
             _limitsGrid.Rows.Item(3).DefaultCellStyle.Font = stile
             _limitsGrid.Rows.Item(3).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT143", Nothing))
-            _limitsGrid.Rows.Item(3).Cells(ciValCol).ReadOnly = False
+            _limitsGrid.Rows.Item(3).Cells(_valueColumn).ReadOnly = False
             _limitsGrid.Rows.Item(3).Visible = False
 
 
@@ -745,21 +745,21 @@ Partial Public Class frmProperties
             _limitsGrid.Rows.Item(4).HeaderCell.Style.Font = stile
             _limitsGrid.Rows.Item(4).DefaultCellStyle.Font = stile
             _limitsGrid.Rows.Item(4).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT144", Nothing))
-            _limitsGrid.Rows.Item(4).Cells(ciValCol).ReadOnly = False
+            _limitsGrid.Rows.Item(4).Cells(_valueColumn).ReadOnly = False
             _limitsGrid.Rows.Item(4).Visible = False
 
             'display's color
             _limitsGrid.Rows.Item(9).HeaderCell.Style.Font = stile
             _limitsGrid.Rows.Item(9).DefaultCellStyle.Font = stile
             _limitsGrid.Rows.Item(9).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT146", Nothing))
-            _limitsGrid.Rows.Item(9).Cells(ciValCol).ReadOnly = False
+            _limitsGrid.Rows.Item(9).Cells(_valueColumn).ReadOnly = False
             _limitsGrid.Rows.Item(9).Visible = False
 
             'units' color
             _limitsGrid.Rows.Item(10).HeaderCell.Style.Font = stile
             _limitsGrid.Rows.Item(10).DefaultCellStyle.Font = stile
             _limitsGrid.Rows.Item(10).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT145", Nothing))
-            _limitsGrid.Rows.Item(10).Cells(ciValCol).ReadOnly = False
+            _limitsGrid.Rows.Item(10).Cells(_valueColumn).ReadOnly = False
             _limitsGrid.Rows.Item(10).Visible = False
 
 
@@ -809,16 +809,16 @@ Partial Public Class frmProperties
 
 
             ClassiAtt.Value = ClassiAtt.Items(0).ToString
-            _potGrid.Rows.Item(0).Cells(ciValCol) = ClassiAtt
-            _potGrid.Rows.Item(0).Cells(ciValCol).ReadOnly = False
+            _potGrid.Rows.Item(0).Cells(_valueColumn) = ClassiAtt
+            _potGrid.Rows.Item(0).Cells(_valueColumn).ReadOnly = False
             _potGrid.Rows.Item(0).Visible = False
 
             'single value? or average?
             _potGrid.Rows.Item(8).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT115", Nothing))
             Dim chkSingPoint As New DataGridViewCheckBoxCell
-            _potGrid.Rows.Item(8).Cells(ciValCol) = chkSingPoint
-            _potGrid.Rows.Item(8).Cells(ciValCol).ReadOnly = True
-            _potGrid.Rows.Item(8).Cells(ciValCol).Style.BackColor = _potGrid.RowHeadersDefaultCellStyle.BackColor
+            _potGrid.Rows.Item(8).Cells(_valueColumn) = chkSingPoint
+            _potGrid.Rows.Item(8).Cells(_valueColumn).ReadOnly = True
+            _potGrid.Rows.Item(8).Cells(_valueColumn).Style.BackColor = _potGrid.RowHeadersDefaultCellStyle.BackColor
             _potGrid.Rows.Item(8).Visible = False
 
 
@@ -827,13 +827,13 @@ Partial Public Class frmProperties
             _potGrid.Rows.Item(9).DefaultCellStyle.Font = stile
             _potGrid.Rows.Item(9).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT115", Nothing))
             Dim chkSingPointEn As New DataGridViewCheckBoxCell
-            _potGrid.Rows.Item(9).Cells(ciValCol) = chkSingPointEn
-            _potGrid.Rows.Item(9).Cells(ciValCol).ReadOnly = False
+            _potGrid.Rows.Item(9).Cells(_valueColumn) = chkSingPointEn
+            _potGrid.Rows.Item(9).Cells(_valueColumn).ReadOnly = False
             _potGrid.Rows.Item(9).Visible = False
 
             'verticale o orizzontale'
 
-            _potGrid.Rows.Item(1).Cells(ciValCol).ReadOnly = False
+            _potGrid.Rows.Item(1).Cells(_valueColumn).ReadOnly = False
             _potGrid.Rows.Item(1).Visible = False
 
 
@@ -847,8 +847,8 @@ Partial Public Class frmProperties
             chkHorVert.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "CHK1", Nothing)))
 
             chkHorVert.Value = chkHorVert.Items(1).ToString
-            _potGrid.Rows.Item(1).Cells(ciValCol) = chkHorVert
-            _potGrid.Rows.Item(1).Cells(ciValCol).ReadOnly = False
+            _potGrid.Rows.Item(1).Cells(_valueColumn) = chkHorVert
+            _potGrid.Rows.Item(1).Cells(_valueColumn).ReadOnly = False
 
             _potGrid.Rows.Item(1).Visible = False
 
@@ -856,8 +856,8 @@ Partial Public Class frmProperties
             'Centro di rotazione
 
             _potGrid.Rows.Item(2).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT166", Nothing))
-            _potGrid.Rows.Item(2).Cells(ciValCol).Style.BackColor = _potGrid.RowHeadersDefaultCellStyle.BackColor
-            _potGrid.Rows.Item(2).Cells(ciValCol).ReadOnly = True
+            _potGrid.Rows.Item(2).Cells(_valueColumn).Style.BackColor = _potGrid.RowHeadersDefaultCellStyle.BackColor
+            _potGrid.Rows.Item(2).Cells(_valueColumn).ReadOnly = True
             _potGrid.Rows.Item(2).Visible = False
 
 
@@ -866,13 +866,13 @@ Partial Public Class frmProperties
             _potGrid.Rows.Item(3).DefaultCellStyle.Font = stile
             _potGrid.Rows.Item(3).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT36", Nothing))
 
-            _potGrid.Rows.Item(3).Cells(ciValCol).ReadOnly = False
+            _potGrid.Rows.Item(3).Cells(_valueColumn).ReadOnly = False
             _potGrid.Rows.Item(3).Visible = False
 
             'vMax
             _potGrid.Rows.Item(4).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT167", Nothing))
-            _potGrid.Rows.Item(4).Cells(ciValCol).Style.BackColor = _potGrid.RowHeadersDefaultCellStyle.BackColor
-            _potGrid.Rows.Item(4).Cells(ciValCol).ReadOnly = True
+            _potGrid.Rows.Item(4).Cells(_valueColumn).Style.BackColor = _potGrid.RowHeadersDefaultCellStyle.BackColor
+            _potGrid.Rows.Item(4).Cells(_valueColumn).ReadOnly = True
             _potGrid.Rows.Item(4).Visible = False
 
             'VMin
@@ -880,20 +880,20 @@ Partial Public Class frmProperties
             _potGrid.Rows.Item(5).HeaderCell.Style.Font = stile
             _potGrid.Rows.Item(5).DefaultCellStyle.Font = stile
             _potGrid.Rows.Item(5).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT37", Nothing))
-            _potGrid.Rows.Item(5).Cells(ciValCol).ReadOnly = False
+            _potGrid.Rows.Item(5).Cells(_valueColumn).ReadOnly = False
             _potGrid.Rows.Item(5).Visible = False
 
 
             'middle label
             _potGrid.Rows.Item(6).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT119", Nothing))
-            _potGrid.Rows.Item(6).Cells(ciValCol).ReadOnly = True
-            _potGrid.Rows.Item(6).Cells(ciValCol).Style.BackColor = _potGrid.RowHeadersDefaultCellStyle.BackColor
+            _potGrid.Rows.Item(6).Cells(_valueColumn).ReadOnly = True
+            _potGrid.Rows.Item(6).Cells(_valueColumn).Style.BackColor = _potGrid.RowHeadersDefaultCellStyle.BackColor
             _potGrid.Rows.Item(6).Visible = False
 
             _potGrid.Rows.Item(7).HeaderCell.Style.Font = stile
             _potGrid.Rows.Item(7).DefaultCellStyle.Font = stile
             _potGrid.Rows.Item(7).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT119", Nothing))
-            _potGrid.Rows.Item(7).Cells(ciValCol).ReadOnly = False
+            _potGrid.Rows.Item(7).Cells(_valueColumn).ReadOnly = False
             _potGrid.Rows.Item(7).Visible = False
 
             'capsule color
@@ -901,8 +901,8 @@ Partial Public Class frmProperties
             _potGrid.Rows.Item(11).DefaultCellStyle.Font = stile
             _potGrid.Rows.Item(11).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT120", Nothing))
             Dim chkcapsulecolor As New DataGridViewCheckBoxCell
-            _potGrid.Rows.Item(11).Cells(ciValCol) = chkcapsulecolor
-            _potGrid.Rows.Item(11).Cells(ciValCol).ReadOnly = False
+            _potGrid.Rows.Item(11).Cells(_valueColumn) = chkcapsulecolor
+            _potGrid.Rows.Item(11).Cells(_valueColumn).ReadOnly = False
             _potGrid.Rows.Item(11).Visible = False
 
             'capsulevisibility
@@ -910,15 +910,15 @@ Partial Public Class frmProperties
             _potGrid.Rows.Item(10).DefaultCellStyle.Font = stile
             _potGrid.Rows.Item(10).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT121", Nothing))
             Dim chkcapsulevisible As New DataGridViewCheckBoxCell
-            _potGrid.Rows.Item(10).Cells(ciValCol) = chkcapsulevisible
-            _potGrid.Rows.Item(10).Cells(ciValCol).ReadOnly = False
+            _potGrid.Rows.Item(10).Cells(_valueColumn) = chkcapsulevisible
+            _potGrid.Rows.Item(10).Cells(_valueColumn).ReadOnly = False
             _potGrid.Rows.Item(10).Visible = False
 
             'correction type
             _potGrid.Rows.Item(12).HeaderCell.Style.Font = stile
             _potGrid.Rows.Item(12).DefaultCellStyle.Font = stile
             _potGrid.Rows.Item(12).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TXT122", Nothing))
-            _potGrid.Rows.Item(12).Cells(ciValCol).ReadOnly = False
+            _potGrid.Rows.Item(12).Cells(_valueColumn).ReadOnly = False
             _potGrid.Rows.Item(12).Visible = False
 
             Dim bottcham As New DataGridViewButtonCell
@@ -953,10 +953,10 @@ Partial Public Class frmProperties
             ' Items(1) is the second entry read by the loop above. At least two LISTCORRTDTB
             ' entries must exist, or this line throws ArgumentOutOfRangeException.
             comboItems.Value = comboItems.Items(1).ToString
-            _potGrid.Rows.Item(13).Cells(ciValCol) = comboItems
+            _potGrid.Rows.Item(13).Cells(_valueColumn) = comboItems
             ' The correction list is shown read-only, with its tooltip as the explanation.
-            _potGrid.Rows.Item(13).Cells(ciValCol).ReadOnly = True
-            _potGrid.Rows.Item(13).Cells(ciValCol).ToolTipText = AppContext.LoadPhrase("frmProp", "TOOLTIP_CORRECTIONTYPE", Nothing)
+            _potGrid.Rows.Item(13).Cells(_valueColumn).ReadOnly = True
+            _potGrid.Rows.Item(13).Cells(_valueColumn).ToolTipText = AppContext.LoadPhrase("frmProp", "TOOLTIP_CORRECTIONTYPE", Nothing)
 
             _potGrid.Rows.Item(13).Visible = False
 
@@ -999,8 +999,8 @@ Partial Public Class frmProperties
             _commandGrid.Rows.Item(0).DefaultCellStyle.Font = stile
             _commandGrid.Rows.Item(0).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "LABEL_COMMANDENABLE", Nothing))
             Dim chkCommandEnableGui As New DataGridViewCheckBoxCell
-            _commandGrid.Rows.Item(0).Cells(ciValCol) = chkCommandEnableGui
-            _commandGrid.Rows.Item(0).Cells(ciValCol).ReadOnly = False
+            _commandGrid.Rows.Item(0).Cells(_valueColumn) = chkCommandEnableGui
+            _commandGrid.Rows.Item(0).Cells(_valueColumn).ReadOnly = False
             ' Unlike the other pages, most command rows start visible. Only rows 5 and 6 start
             ' hidden.
             _commandGrid.Rows.Item(0).Visible = True
@@ -1010,7 +1010,7 @@ Partial Public Class frmProperties
             _commandGrid.Rows.Item(1).DefaultCellStyle.Font = stile
             _commandGrid.Rows.Item(1).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "LABEL_COMMANDVALUE_ON", Nothing))
 
-            _commandGrid.Rows.Item(1).Cells(ciValCol).ReadOnly = False
+            _commandGrid.Rows.Item(1).Cells(_valueColumn).ReadOnly = False
 
             _commandGrid.Rows.Item(1).Visible = True
 
@@ -1018,7 +1018,7 @@ Partial Public Class frmProperties
             _commandGrid.Rows.Item(2).DefaultCellStyle.Font = stile
             _commandGrid.Rows.Item(2).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "LABEL_COMMANDVALUE_OFF", Nothing))
 
-            _commandGrid.Rows.Item(2).Cells(ciValCol).ReadOnly = False
+            _commandGrid.Rows.Item(2).Cells(_valueColumn).ReadOnly = False
 
             _commandGrid.Rows.Item(2).Visible = True
 
@@ -1030,8 +1030,8 @@ Partial Public Class frmProperties
             comboItemsTypes.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "COMMANDIMAGE_SWITCH", Nothing)))
 
             comboItemsTypes.Value = comboItemsTypes.Items(0).ToString
-            _commandGrid.Rows.Item(3).Cells(ciValCol) = comboItemsTypes
-            _commandGrid.Rows.Item(3).Cells(ciValCol).ReadOnly = False
+            _commandGrid.Rows.Item(3).Cells(_valueColumn) = comboItemsTypes
+            _commandGrid.Rows.Item(3).Cells(_valueColumn).ReadOnly = False
 
             _commandGrid.Rows.Item(3).Visible = True
 
@@ -1050,8 +1050,8 @@ Partial Public Class frmProperties
                 comboShortcuts.Items.Add(Trim(AppContext.LoadPhrase("frmProp", "COMMANDSHORTCUT", myStr)))
             Next
             comboShortcuts.Value = comboShortcuts.Items(0).ToString
-            _commandGrid.Rows.Item(4).Cells(ciValCol) = comboShortcuts
-            _commandGrid.Rows.Item(4).Cells(ciValCol).ReadOnly = False
+            _commandGrid.Rows.Item(4).Cells(_valueColumn) = comboShortcuts
+            _commandGrid.Rows.Item(4).Cells(_valueColumn).ReadOnly = False
 
             _commandGrid.Rows.Item(4).Visible = True
 
@@ -1060,7 +1060,7 @@ Partial Public Class frmProperties
             _commandGrid.Rows.Item(5).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "LABEL_COMMANDSIZE", Nothing))
 
 
-            _commandGrid.Rows.Item(5).Cells(ciValCol).ReadOnly = False
+            _commandGrid.Rows.Item(5).Cells(_valueColumn).ReadOnly = False
 
             _commandGrid.Rows.Item(5).Visible = False
 
@@ -1080,11 +1080,11 @@ Partial Public Class frmProperties
             ' pressedQFlat image. The four size arguments are a quarter and a half of its width
             ' and height, e.g. 10, 20, 10, 20 for a 40 by 40 image. CInt rounds halves to even, so
             ' a width of 10 gives 2 and 5.
-            _commandGrid.Rows.Item(6).Cells(ciValCol).Style.BackColor = (GetAverageColor(ChangeHue(FormController.ActiveControl.CommandHue, My.Resources.pressedQFlat), CInt(My.Resources.pressedQFlat.Width * 0.25), CInt(My.Resources.pressedQFlat.Width * 0.5), CInt(My.Resources.pressedQFlat.Height * 0.25), CInt(My.Resources.pressedQFlat.Height * 0.5)))
+            _commandGrid.Rows.Item(6).Cells(_valueColumn).Style.BackColor = (GetAverageColor(ChangeHue(FormController.ActiveControl.CommandHue, My.Resources.pressedQFlat), CInt(My.Resources.pressedQFlat.Width * 0.25), CInt(My.Resources.pressedQFlat.Width * 0.5), CInt(My.Resources.pressedQFlat.Height * 0.25), CInt(My.Resources.pressedQFlat.Height * 0.5)))
             ' The cell holds the raw hue while its back color shows the result. Both come from the
             ' same CommandHue and must change together.
-            _commandGrid.Rows.Item(6).Cells(ciValCol).Value = FormController.ActiveControl.CommandHue
-            _commandGrid.Rows.Item(6).Cells(ciValCol).ReadOnly = True
+            _commandGrid.Rows.Item(6).Cells(_valueColumn).Value = FormController.ActiveControl.CommandHue
+            _commandGrid.Rows.Item(6).Cells(_valueColumn).ReadOnly = True
 
             _commandGrid.Rows.Item(6).Visible = False
 
@@ -1125,8 +1125,8 @@ Partial Public Class frmProperties
 
             _sliderGrid.Rows.Item(0).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "LABEL_CUSTOMSLIDERMANAGEMENT", Nothing))
             Dim chkEnableCustomSliders As New DataGridViewCheckBoxCell
-            _sliderGrid.Rows.Item(0).Cells(ciValCol) = chkEnableCustomSliders
-            _sliderGrid.Rows.Item(0).Cells(ciValCol).ReadOnly = False
+            _sliderGrid.Rows.Item(0).Cells(_valueColumn) = chkEnableCustomSliders
+            _sliderGrid.Rows.Item(0).Cells(_valueColumn).ReadOnly = False
             ' Rows 0, 1, 2 and 4 start visible, and row 3 starts hidden.
             _sliderGrid.Rows.Item(0).Visible = True
 
@@ -1135,30 +1135,30 @@ Partial Public Class frmProperties
 
             _sliderGrid.Rows.Item(1).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "LABEL_CUSTOMSLIDERENABLED", Nothing))
             Dim chkEnableCustomSlidersCommon As New DataGridViewCheckBoxCell
-            _sliderGrid.Rows.Item(1).Cells(ciValCol) = chkEnableCustomSlidersCommon
-            _sliderGrid.Rows.Item(1).Cells(ciValCol).ReadOnly = False
+            _sliderGrid.Rows.Item(1).Cells(_valueColumn) = chkEnableCustomSlidersCommon
+            _sliderGrid.Rows.Item(1).Cells(_valueColumn).ReadOnly = False
             _sliderGrid.Rows.Item(1).Visible = True
 
             _sliderGrid.Rows.Item(2).HeaderCell.Style.Font = stile
             _sliderGrid.Rows.Item(2).DefaultCellStyle.Font = stile
             _sliderGrid.Rows.Item(2).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "LABEL_CUSTOMSLIDERMANUALDISABLING", Nothing))
             Dim chkEnableCustomSlidersManualDisabling As New DataGridViewCheckBoxCell
-            _sliderGrid.Rows.Item(2).Cells(ciValCol) = chkEnableCustomSlidersManualDisabling
-            _sliderGrid.Rows.Item(2).Cells(ciValCol).ReadOnly = False
+            _sliderGrid.Rows.Item(2).Cells(_valueColumn) = chkEnableCustomSlidersManualDisabling
+            _sliderGrid.Rows.Item(2).Cells(_valueColumn).ReadOnly = False
             _sliderGrid.Rows.Item(2).Visible = True
 
             _sliderGrid.Rows.Item(3).HeaderCell.Style.Font = stile
             _sliderGrid.Rows.Item(3).DefaultCellStyle.Font = stile
             _sliderGrid.Rows.Item(3).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "LABEL_CUSTOMSLIDERMAXSTEP", Nothing))
-            _sliderGrid.Rows.Item(3).Cells(ciValCol).ReadOnly = False
+            _sliderGrid.Rows.Item(3).Cells(_valueColumn).ReadOnly = False
             _sliderGrid.Rows.Item(3).Visible = False
 
             _sliderGrid.Rows.Item(4).HeaderCell.Style.Font = stile
             _sliderGrid.Rows.Item(4).DefaultCellStyle.Font = stile
             _sliderGrid.Rows.Item(4).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "LABEL_CUSTOMSLIDERCHANGESINSTANTLYAPPLIED", Nothing))
             Dim chkChangesInstantlyApplied As New DataGridViewCheckBoxCell
-            _sliderGrid.Rows.Item(4).Cells(ciValCol) = chkChangesInstantlyApplied
-            _sliderGrid.Rows.Item(4).Cells(ciValCol).ReadOnly = False
+            _sliderGrid.Rows.Item(4).Cells(_valueColumn) = chkChangesInstantlyApplied
+            _sliderGrid.Rows.Item(4).Cells(_valueColumn).ReadOnly = False
             _sliderGrid.Rows.Item(4).Visible = True
 
 

@@ -142,7 +142,7 @@ Partial Public Class frmProperties
 
                             ' The derived format is written back to row 12 so that the grid and
                             ' the control stay in step.
-                            _scalingGrid.Rows(12).Cells(ByIndexOrName).Value = FormController.ActiveControl.CustomFormat
+                            _scalingGrid.Rows(12).Cells(_valueColumn).Value = FormController.ActiveControl.CustomFormat
                     End Select
                 End If
 
@@ -284,22 +284,22 @@ Partial Public Class frmProperties
                 ' cell. For example, 10 becomes 15 and 400 becomes 300.
                 If FormController.StatusLedFlags(8) = False Then
                     Try
-                        leddiameter = CInt(_ledGrid.Rows(8).Cells(ByIndexOrName).Value)
+                        leddiameter = CInt(_ledGrid.Rows(8).Cells(_valueColumn).Value)
                     Catch ex As Exception
                         SuperDebugPrint(ex.Message)
                         leddiameter = 27
-                        _ledGrid.Rows(8).Cells(ByIndexOrName).Value = leddiameter.ToString
+                        _ledGrid.Rows(8).Cells(_valueColumn).Value = leddiameter.ToString
                     End Try
 
                     'SE VA OLTRE LE SOGLIE MIN e MAX VERRO' AUTOMATICAMENTE RIPORTATO AD UN VALORE COMPRESO NELL'INTERVALLO CONSENTITO
                     If leddiameter < 15 Then
                         leddiameter = 15
-                        _ledGrid.Rows(8).Cells(ByIndexOrName).Value = leddiameter.ToString
+                        _ledGrid.Rows(8).Cells(_valueColumn).Value = leddiameter.ToString
                     End If
 
                     If leddiameter > 300 Then
                         leddiameter = 300
-                        _ledGrid.Rows(8).Cells(ByIndexOrName).Value = leddiameter.ToString
+                        _ledGrid.Rows(8).Cells(_valueColumn).Value = leddiameter.ToString
                     End If
 
                     If FormController.ActiveControl.LedOrGaugeOrCustomControlSize <> leddiameter Then
@@ -311,9 +311,9 @@ Partial Public Class frmProperties
 
                 If FormController.StatusLedFlags(0) = False Then
                     Dim LedColor As Byte
-                    Dim tempint As Integer = DirectCast(_ledGrid.Rows(0).Cells(ByIndexOrName), DataGridViewComboBoxCell).Items.Count - 1
+                    Dim tempint As Integer = DirectCast(_ledGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items.Count - 1
                     For i As Integer = 0 To tempint
-                        If CStr(_ledGrid.Rows(0).Cells(ByIndexOrName).Value) = DirectCast(_ledGrid.Rows(0).Cells(ByIndexOrName), DataGridViewComboBoxCell).Items(i).ToString Then
+                        If CStr(_ledGrid.Rows(0).Cells(_valueColumn).Value) = DirectCast(_ledGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items(i).ToString Then
 
                             ' The combo position is not the stored ID: item 3 is stored as 0, and
                             ' items 0 to 2 are stored as 1 to 3. If no item matches, or the
@@ -348,17 +348,17 @@ Partial Public Class frmProperties
 
                     ' Val returns 0 for empty or non-numeric cells, so such cells set a limit of 0
                     ' rather than raising an error.
-                    cifra1 = Val((_ledGrid.Rows(3).Cells(ByIndexOrName).Value))
-                    cifra2 = Val((_ledGrid.Rows(5).Cells(ByIndexOrName).Value))
-                    Dim lowerBoundTemp As Boolean = CBool(_ledGrid.Rows(4).Cells(ByIndexOrName).Value)
-                    Dim upperBoundTemp As Boolean = CBool(_ledGrid.Rows(6).Cells(ByIndexOrName).Value)
+                    cifra1 = Val((_ledGrid.Rows(3).Cells(_valueColumn).Value))
+                    cifra2 = Val((_ledGrid.Rows(5).Cells(_valueColumn).Value))
+                    Dim lowerBoundTemp As Boolean = CBool(_ledGrid.Rows(4).Cells(_valueColumn).Value)
+                    Dim upperBoundTemp As Boolean = CBool(_ledGrid.Rows(6).Cells(_valueColumn).Value)
 
                     Dim bitIndex As Integer
                     Try
                         ' Val stops at the first character that is not part of a number and CInt
                         ' rounds. So "3abc" becomes 3 and "3.7" becomes 4. The normalised value is
                         ' then written back to row 7 below.
-                        bitIndex = CInt(Val(_ledGrid.Rows(7).Cells(ByIndexOrName).Value))
+                        bitIndex = CInt(Val(_ledGrid.Rows(7).Cells(_valueColumn).Value))
                     Catch ex As Exception
                         SuperDebugPrint(ex.Message)
                         ' Parse failure keeps the element's current bit index instead of zeroing
@@ -366,25 +366,25 @@ Partial Public Class frmProperties
                         bitIndex = FormController.ActiveControl.BitIndex
                     End Try
 
-                    If CStr(bitIndex).Trim <> CStr(_ledGrid.Rows(7).Cells(ByIndexOrName).Value).Trim Then
-                        _ledGrid.Rows(7).Cells(ByIndexOrName).Value = CStr(bitIndex).Trim
+                    If CStr(bitIndex).Trim <> CStr(_ledGrid.Rows(7).Cells(_valueColumn).Value).Trim Then
+                        _ledGrid.Rows(7).Cells(_valueColumn).Value = CStr(bitIndex).Trim
                     End If
 
-                    Dim descrizionetempstring As String = CStr(_ledGrid.Rows(2).Cells(ByIndexOrName).Value)
+                    Dim descrizionetempstring As String = CStr(_ledGrid.Rows(2).Cells(_valueColumn).Value)
 
                     Dim bitstatus As Integer
-                    Dim tipoConfrontoTesto As String = CStr(_ledGrid.Rows(1).Cells(ByIndexOrName).Value)
+                    Dim tipoConfrontoTesto As String = CStr(_ledGrid.Rows(1).Cells(_valueColumn).Value)
                     ' If the text matches none of the five items, bitstatus keeps its default of 0
                     ' and is handled as the first comparison.
-                    If tipoConfrontoTesto = DirectCast(_ledGrid.Rows(1).Cells(ByIndexOrName), DataGridViewComboBoxCell).Items(0).ToString Then
+                    If tipoConfrontoTesto = DirectCast(_ledGrid.Rows(1).Cells(_valueColumn), DataGridViewComboBoxCell).Items(0).ToString Then
                         bitstatus = 0
-                    ElseIf tipoConfrontoTesto = DirectCast(_ledGrid.Rows(1).Cells(ByIndexOrName), DataGridViewComboBoxCell).Items(1).ToString Then
+                    ElseIf tipoConfrontoTesto = DirectCast(_ledGrid.Rows(1).Cells(_valueColumn), DataGridViewComboBoxCell).Items(1).ToString Then
                         bitstatus = 1
-                    ElseIf tipoConfrontoTesto = DirectCast(_ledGrid.Rows(1).Cells(ByIndexOrName), DataGridViewComboBoxCell).Items(2).ToString Then
+                    ElseIf tipoConfrontoTesto = DirectCast(_ledGrid.Rows(1).Cells(_valueColumn), DataGridViewComboBoxCell).Items(2).ToString Then
                         bitstatus = 2
-                    ElseIf tipoConfrontoTesto = DirectCast(_ledGrid.Rows(1).Cells(ByIndexOrName), DataGridViewComboBoxCell).Items(3).ToString Then
+                    ElseIf tipoConfrontoTesto = DirectCast(_ledGrid.Rows(1).Cells(_valueColumn), DataGridViewComboBoxCell).Items(3).ToString Then
                         bitstatus = 3
-                    ElseIf tipoConfrontoTesto = DirectCast(_ledGrid.Rows(1).Cells(ByIndexOrName), DataGridViewComboBoxCell).Items(4).ToString Then
+                    ElseIf tipoConfrontoTesto = DirectCast(_ledGrid.Rows(1).Cells(_valueColumn), DataGridViewComboBoxCell).Items(4).ToString Then
                         bitstatus = 4
                     Else
                     End If
@@ -567,22 +567,22 @@ Partial Public Class frmProperties
                 ' here is different.
                 If FormController.CellFlags(0) = False Then
                     Try
-                        CustomSizetemp = CInt(_limitsGrid.Rows(0).Cells(ByIndexOrName).Value)
+                        CustomSizetemp = CInt(_limitsGrid.Rows(0).Cells(_valueColumn).Value)
                     Catch ex As Exception
                         SuperDebugPrint(ex.Message)
                         CustomSizetemp = 300
-                        _limitsGrid.Rows(0).Cells(ByIndexOrName).Value = CustomSizetemp.ToString
+                        _limitsGrid.Rows(0).Cells(_valueColumn).Value = CustomSizetemp.ToString
                     End Try
 
                     'SE VA OLTRE LE SOGLIE MIN e MAX VERRO' AUTOMATICAMENTE RIPORTATO AD UN VALORE COMPRESO NELL'INTERVALLO CONSENTITO
                     If CustomSizetemp < 130 Then
                         CustomSizetemp = 130
-                        _limitsGrid.Rows(0).Cells(ByIndexOrName).Value = CustomSizetemp.ToString
+                        _limitsGrid.Rows(0).Cells(_valueColumn).Value = CustomSizetemp.ToString
                     End If
 
                     If CustomSizetemp > 500 Then
                         CustomSizetemp = 500
-                        _limitsGrid.Rows(0).Cells(ByIndexOrName).Value = CustomSizetemp.ToString
+                        _limitsGrid.Rows(0).Cells(_valueColumn).Value = CustomSizetemp.ToString
                     End If
 
                     If FormController.ActiveControl.LedOrGaugeOrCustomControlSize <> CustomSizetemp Then
@@ -598,22 +598,22 @@ Partial Public Class frmProperties
                     Dim GaugeRequestedDivider As Integer
 
                     Try
-                        GaugeRequestedDivider = CInt(_limitsGrid.Rows(4).Cells(ByIndexOrName).Value)
+                        GaugeRequestedDivider = CInt(_limitsGrid.Rows(4).Cells(_valueColumn).Value)
                     Catch ex As Exception
                         SuperDebugPrint(ex.Message)
                         GaugeRequestedDivider = 0
-                        _limitsGrid.Rows(4).Cells(ByIndexOrName).Value = GaugeRequestedDivider.ToString
+                        _limitsGrid.Rows(4).Cells(_valueColumn).Value = GaugeRequestedDivider.ToString
                     End Try
 
                     'SE VA OLTRE LE SOGLIE MIN e MAX VERRO' AUTOMATICAMENTE RIPORTATO AD UN VALORE COMPRESO NELL'INTERVALLO CONSENTITO
                     If GaugeRequestedDivider < 0 Then
                         GaugeRequestedDivider = 0
-                        _limitsGrid.Rows(4).Cells(ByIndexOrName).Value = GaugeRequestedDivider.ToString
+                        _limitsGrid.Rows(4).Cells(_valueColumn).Value = GaugeRequestedDivider.ToString
                     End If
 
                     If GaugeRequestedDivider > 10000000 Then
                         GaugeRequestedDivider = 10000000
-                        _limitsGrid.Rows(4).Cells(ByIndexOrName).Value = GaugeRequestedDivider.ToString
+                        _limitsGrid.Rows(4).Cells(_valueColumn).Value = GaugeRequestedDivider.ToString
                     End If
 
                     If FormController.ActiveControl.GaugeRequestedDivider <> GaugeRequestedDivider Then
@@ -631,22 +631,22 @@ Partial Public Class frmProperties
                         ' The delay is parsed with ValVirgole, clamped to 0–1, and written back
                         ' with 2 decimals and "." as the separator. For example, 1.5 is shown as 1
                         ' and -0.2 as 0.
-                        GaugeDelay = ValVirgole(CStr(_limitsGrid.Rows(10).Cells(ByIndexOrName).Value), False)
+                        GaugeDelay = ValVirgole(CStr(_limitsGrid.Rows(10).Cells(_valueColumn).Value), False)
                     Catch ex As Exception
                         SuperDebugPrint(ex.Message)
                         GaugeDelay = 0
-                        _limitsGrid.Rows(10).Cells(ByIndexOrName).Value = NUM_to_STRINGA_decimali_significativi(GaugeDelay, 2, ".")
+                        _limitsGrid.Rows(10).Cells(_valueColumn).Value = NUM_to_STRINGA_decimali_significativi(GaugeDelay, 2, ".")
                     End Try
 
                     'SE VA OLTRE LE SOGLIE MIN e MAX VERRO' AUTOMATICAMENTE RIPORTATO AD UN VALORE COMPRESO NELL'INTERVALLO CONSENTITO
                     If GaugeDelay < 0 Then
                         GaugeDelay = 0
-                        _limitsGrid.Rows(10).Cells(ByIndexOrName).Value = NUM_to_STRINGA_decimali_significativi(GaugeDelay, 2, ".")
+                        _limitsGrid.Rows(10).Cells(_valueColumn).Value = NUM_to_STRINGA_decimali_significativi(GaugeDelay, 2, ".")
                     End If
 
                     If GaugeDelay > 1 Then
                         GaugeDelay = 1
-                        _limitsGrid.Rows(10).Cells(ByIndexOrName).Value = NUM_to_STRINGA_decimali_significativi(GaugeDelay, 2, ".")
+                        _limitsGrid.Rows(10).Cells(_valueColumn).Value = NUM_to_STRINGA_decimali_significativi(GaugeDelay, 2, ".")
                     End If
 
                     If FormController.ActiveControl.GaugeDelay <> GaugeDelay Then
@@ -661,22 +661,22 @@ Partial Public Class frmProperties
                     Try
                         ' The major value is clamped to 0–10,000,000 and written back with 10
                         ' decimals.
-                        GaugeMajor = ValVirgole(CStr(_limitsGrid.Rows(9).Cells(ByIndexOrName).Value), False)
+                        GaugeMajor = ValVirgole(CStr(_limitsGrid.Rows(9).Cells(_valueColumn).Value), False)
                     Catch ex As Exception
                         SuperDebugPrint(ex.Message)
                         GaugeMajor = 0
-                        _limitsGrid.Rows(9).Cells(ByIndexOrName).Value = NUM_to_STRINGA_decimali_significativi(GaugeMajor, 10, ".")
+                        _limitsGrid.Rows(9).Cells(_valueColumn).Value = NUM_to_STRINGA_decimali_significativi(GaugeMajor, 10, ".")
                     End Try
 
                     'SE VA OLTRE LE SOGLIE MIN e MAX VERRO' AUTOMATICAMENTE RIPORTATO AD UN VALORE COMPRESO NELL'INTERVALLO CONSENTITO
                     If GaugeMajor < 0 Then
                         GaugeMajor = 0
-                        _limitsGrid.Rows(9).Cells(ByIndexOrName).Value = NUM_to_STRINGA_decimali_significativi(GaugeMajor, 10, ".")
+                        _limitsGrid.Rows(9).Cells(_valueColumn).Value = NUM_to_STRINGA_decimali_significativi(GaugeMajor, 10, ".")
                     End If
 
                     If GaugeMajor > 10000000.0 Then
                         GaugeMajor = 10000000.0
-                        _limitsGrid.Rows(9).Cells(ByIndexOrName).Value = NUM_to_STRINGA_decimali_significativi(GaugeMajor, 10, ".")
+                        _limitsGrid.Rows(9).Cells(_valueColumn).Value = NUM_to_STRINGA_decimali_significativi(GaugeMajor, 10, ".")
                     End If
 
                     If FormController.ActiveControl.GaugeMajor <> GaugeMajor Then
@@ -761,20 +761,20 @@ Partial Public Class frmProperties
                 ' sliderID maps items 0 to 6 onto 1 to 7. If no item matches, it stays 0 and 0 is
                 ' applied to PotSliderID.
                 If EnabledRow(_customControlGrid, 0) Then
-                    testoSelezionato = CStr(_customControlGrid.Rows(0).Cells(ByIndexOrName).Value)
-                    If testoSelezionato = DirectCast(_customControlGrid.Rows(0).Cells(ByIndexOrName), DataGridViewComboBoxCell).Items(0).ToString Then
+                    testoSelezionato = CStr(_customControlGrid.Rows(0).Cells(_valueColumn).Value)
+                    If testoSelezionato = DirectCast(_customControlGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items(0).ToString Then
                         sliderID = 1
-                    ElseIf testoSelezionato = DirectCast(_customControlGrid.Rows(0).Cells(ByIndexOrName), DataGridViewComboBoxCell).Items(1).ToString Then
+                    ElseIf testoSelezionato = DirectCast(_customControlGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items(1).ToString Then
                         sliderID = 2
-                    ElseIf testoSelezionato = DirectCast(_customControlGrid.Rows(0).Cells(ByIndexOrName), DataGridViewComboBoxCell).Items(2).ToString Then
+                    ElseIf testoSelezionato = DirectCast(_customControlGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items(2).ToString Then
                         sliderID = 3
-                    ElseIf testoSelezionato = DirectCast(_customControlGrid.Rows(0).Cells(ByIndexOrName), DataGridViewComboBoxCell).Items(3).ToString Then
+                    ElseIf testoSelezionato = DirectCast(_customControlGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items(3).ToString Then
                         sliderID = 4
-                    ElseIf testoSelezionato = DirectCast(_customControlGrid.Rows(0).Cells(ByIndexOrName), DataGridViewComboBoxCell).Items(4).ToString Then
+                    ElseIf testoSelezionato = DirectCast(_customControlGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items(4).ToString Then
                         sliderID = 5
-                    ElseIf testoSelezionato = DirectCast(_customControlGrid.Rows(0).Cells(ByIndexOrName), DataGridViewComboBoxCell).Items(5).ToString Then
+                    ElseIf testoSelezionato = DirectCast(_customControlGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items(5).ToString Then
                         sliderID = 6
-                    ElseIf testoSelezionato = DirectCast(_customControlGrid.Rows(0).Cells(ByIndexOrName), DataGridViewComboBoxCell).Items(6).ToString Then
+                    ElseIf testoSelezionato = DirectCast(_customControlGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items(6).ToString Then
                         sliderID = 7
                     End If
                     If FormController.ActiveControl.PotSliderID <> sliderID Then
@@ -787,7 +787,7 @@ Partial Public Class frmProperties
                 ' Only the 0 to 1 and 1 to 0 transitions are handled. A stored value other than 0
                 ' or 1 is left as it is, whatever the checkbox says.
                 If EnabledRow(_customControlGrid, 9) Then
-                    If CBool(_customControlGrid.Rows((9)).Cells(ByIndexOrName).Value) = True Then
+                    If CBool(_customControlGrid.Rows((9)).Cells(_valueColumn).Value) = True Then
                         If FormController.ActiveControl.CustomPotSpedDefaultSeDisab = 0 Then
                             FormController.ActiveControl.CustomPotSpedDefaultSeDisab = 1
                             _hasChanges = True
@@ -802,10 +802,10 @@ Partial Public Class frmProperties
 
                 ' If neither item matches, orientamento stays 0, the same as item 0.
                 If EnabledRow(_customControlGrid, 1) Then
-                    testoSelezionato = CStr(_customControlGrid.Rows(1).Cells(ByIndexOrName).Value)
-                    If testoSelezionato = DirectCast(_customControlGrid.Rows(1).Cells(ByIndexOrName), DataGridViewComboBoxCell).Items(0).ToString Then
+                    testoSelezionato = CStr(_customControlGrid.Rows(1).Cells(_valueColumn).Value)
+                    If testoSelezionato = DirectCast(_customControlGrid.Rows(1).Cells(_valueColumn), DataGridViewComboBoxCell).Items(0).ToString Then
                         orientamento = 0
-                    ElseIf testoSelezionato = DirectCast(_customControlGrid.Rows(1).Cells(ByIndexOrName), DataGridViewComboBoxCell).Items(1).ToString Then
+                    ElseIf testoSelezionato = DirectCast(_customControlGrid.Rows(1).Cells(_valueColumn), DataGridViewComboBoxCell).Items(1).ToString Then
                         orientamento = 1
 
                     Else
@@ -833,7 +833,7 @@ Partial Public Class frmProperties
 
                 If EnabledRow(_customControlGrid, 3) Then
 
-                    valoreIng = Val((_customControlGrid.Rows(3).Cells(ByIndexOrName).Value))
+                    valoreIng = Val((_customControlGrid.Rows(3).Cells(_valueColumn).Value))
                     ' The value typed in row 3 is converted to the device binary form, and that
                     ' result is what gets compared and stored. Val turns non-numeric text into 0,
                     ' so such text is applied as the binary for 0.
@@ -850,7 +850,7 @@ Partial Public Class frmProperties
                 If EnabledRow(_customControlGrid, 5) Then
 
 
-                    valoreIng = Val((_customControlGrid.Rows(5).Cells(ByIndexOrName).Value))
+                    valoreIng = Val((_customControlGrid.Rows(5).Cells(_valueColumn).Value))
                     valoreBin = AppContext.Devices(0).ECTCommObj.Ingtobin_X(valoreIng, FormController.ActiveControl, AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get).ElfOriented)
                     If FormController.ActiveControl.PotLimMaxCustom_NOT_scaled <> valoreBin Then
 
@@ -861,7 +861,7 @@ Partial Public Class frmProperties
                 End If
 
                 If EnabledRow(_customControlGrid, 7) Then
-                    valoreIng = Val((_customControlGrid.Rows(7).Cells(ByIndexOrName).Value))
+                    valoreIng = Val((_customControlGrid.Rows(7).Cells(_valueColumn).Value))
                     valoreBin = AppContext.Devices(0).ECTCommObj.Ingtobin_X(valoreIng, FormController.ActiveControl, AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get).ElfOriented)
                     If FormController.ActiveControl.CustomDatoDefaultInBinario_positivo <> valoreBin Then
                         FormController.ActiveControl.CustomDatoDefaultInBinario_positivo = valoreBin
@@ -883,7 +883,7 @@ Partial Public Class frmProperties
                 If EnabledRow(_customControlGrid, 11) Then
 
 
-                    If CBool(_customControlGrid.Rows((11)).Cells(ByIndexOrName).Value) = True Then
+                    If CBool(_customControlGrid.Rows((11)).Cells(_valueColumn).Value) = True Then
                         If Not FormController.ActiveControl.StoreToCalibration1Enable Then
                             FormController.ActiveControl.StoreToCalibration1Enable = True
                             _hasChanges = True
@@ -900,26 +900,26 @@ Partial Public Class frmProperties
                 ' Row 11 is read above, before row 10 is applied. In the same pass, a ticked row
                 ' 11 can be stored and then cleared again here when map visibility goes off.
                 If EnabledRow(_customControlGrid, 10) Then
-                    If FormController.ActiveControl.StoreMapVisibility <> CBool(_customControlGrid.Rows((10)).Cells(ByIndexOrName).Value) Then
-                        FormController.ActiveControl.StoreMapVisibility = CBool(_customControlGrid.Rows((10)).Cells(ByIndexOrName).Value)
+                    If FormController.ActiveControl.StoreMapVisibility <> CBool(_customControlGrid.Rows((10)).Cells(_valueColumn).Value) Then
+                        FormController.ActiveControl.StoreMapVisibility = CBool(_customControlGrid.Rows((10)).Cells(_valueColumn).Value)
                         If FormController.ActiveControl.StoreMapVisibility = False Then 'quindi se è a falso potrei averla modificata
                             ' Turning map visibility off forces the calibration store off and
                             ' writes False back to row 11, so that the next pass does not read a
                             ' stale tick.
                             If FormController.ActiveControl.StoreToCalibration1Enable Then 'DEVO SOLO VERIFICARE CHE SIA CORRETTAMENTE DISABILITATA
                                 FormController.ActiveControl.StoreToCalibration1Enable = False
-                                _customControlGrid.Rows((11)).Cells(ByIndexOrName).Value = FormController.ActiveControl.StoreToCalibration1Enable
+                                _customControlGrid.Rows((11)).Cells(_valueColumn).Value = FormController.ActiveControl.StoreToCalibration1Enable
                             End If
                         End If
                         ' Row 11 can only be edited while map visibility is on.
-                        _customControlGrid.Rows((11)).Cells(ByIndexOrName).ReadOnly = Not FormController.ActiveControl.StoreMapVisibility
+                        _customControlGrid.Rows((11)).Cells(_valueColumn).ReadOnly = Not FormController.ActiveControl.StoreMapVisibility
                         _hasChanges = True
                     End If
                 End If
 
                 If EnabledRow(_customControlGrid, 12) Then
-                    If FormController.ActiveControl.StoreDescriptorName <> CStr(_customControlGrid.Rows((12)).Cells(ByIndexOrName).Value) Then
-                        FormController.ActiveControl.StoreDescriptorName = CStr(_customControlGrid.Rows((12)).Cells(ByIndexOrName).Value)
+                    If FormController.ActiveControl.StoreDescriptorName <> CStr(_customControlGrid.Rows((12)).Cells(_valueColumn).Value) Then
+                        FormController.ActiveControl.StoreDescriptorName = CStr(_customControlGrid.Rows((12)).Cells(_valueColumn).Value)
                         _hasChanges = True
                     End If
                 End If
@@ -928,8 +928,8 @@ Partial Public Class frmProperties
                     Dim CorrectionTypeATempindex As Integer
                     ' If the cell text matches no item, the index stays 0 and is applied as item
                     ' 0.
-                    For indiceVoce As Integer = 0 To DirectCast(_customControlGrid.Rows((13)).Cells(ByIndexOrName), DataGridViewComboBoxCell).Items.Count - 1
-                        If CStr(_customControlGrid.Rows((13)).Cells(ByIndexOrName).Value) = DirectCast(_customControlGrid.Rows((13)).Cells(ByIndexOrName), DataGridViewComboBoxCell).Items(indiceVoce).ToString Then
+                    For indiceVoce As Integer = 0 To DirectCast(_customControlGrid.Rows((13)).Cells(_valueColumn), DataGridViewComboBoxCell).Items.Count - 1
+                        If CStr(_customControlGrid.Rows((13)).Cells(_valueColumn).Value) = DirectCast(_customControlGrid.Rows((13)).Cells(_valueColumn), DataGridViewComboBoxCell).Items(indiceVoce).ToString Then
                             CorrectionTypeATempindex = indiceVoce
                             Exit For
                         End If

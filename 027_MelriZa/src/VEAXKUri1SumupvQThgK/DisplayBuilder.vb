@@ -87,22 +87,22 @@ Partial Friend Class DisplayController
 		End If
 		' Form state is updated before any lookup can fail, so a False result still leaves the new
 		' device name and loaded parameters behind.
-		MelriZaCommonModule.FormStates(CurrentFormIndex).Base.Devicename = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(deviceKey).GetDeviceKeyWithOrWithoutMultiDeviceId
+		MelriZaCommonModule.FormStates(FormIndex).Base.Devicename = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(deviceKey).GetDeviceKeyWithOrWithoutMultiDeviceId
 		windowTitle = App.DeviceStatus.CalibrationTools.GetWindowTitle(ctrl)
-		ApplicationRuntime.PollingModule.LoadDeviceParameters(CurrentFormIndex, windowTitle)
+		ApplicationRuntime.PollingModule.LoadDeviceParameters(FormIndex, windowTitle)
 		baseAddress = 0
-		typeRows = calibrationData.Tables("CalibrationTypes").Select("ID = '" & MelriZaCommonModule.FormStates(CurrentFormIndex).Base.Descriptor & "'")
+		typeRows = calibrationData.Tables("CalibrationTypes").Select("ID = '" & MelriZaCommonModule.FormStates(FormIndex).Base.Descriptor & "'")
 		If typeRows.Length = 0 Then
-			categoryRows = calibrationData.Tables("CalibrationTypes").Select("Category = " & MelriZaCommonModule.FormStates(CurrentFormIndex).Base.DescriptorCategory.ToString)
+			categoryRows = calibrationData.Tables("CalibrationTypes").Select("Category = " & MelriZaCommonModule.FormStates(FormIndex).Base.DescriptorCategory.ToString)
 			categoryCount = categoryRows.Length
 			If categoryCount = 0 Then
 				Return False
 			ElseIf categoryCount = 1 Then
-				MelriZaCommonModule.FormStates(CurrentFormIndex).Base.Descriptor = CStr(categoryRows(0).Item("ID"))
-				typeRows = calibrationData.Tables("CalibrationTypes").Select("ID = '" & MelriZaCommonModule.FormStates(CurrentFormIndex).Base.Descriptor & "'")
+				MelriZaCommonModule.FormStates(FormIndex).Base.Descriptor = CStr(categoryRows(0).Item("ID"))
+				typeRows = calibrationData.Tables("CalibrationTypes").Select("ID = '" & MelriZaCommonModule.FormStates(FormIndex).Base.Descriptor & "'")
 				Modified(True)
 			ElseIf categoryCount > 1 Then
-				Select Case MelriZaCommonModule.FormStates(CurrentFormIndex).Base.DescriptorCategory
+				Select Case MelriZaCommonModule.FormStates(FormIndex).Base.DescriptorCategory
 					Case CategorieCalibrazione.LookUp1D
 						extension = ".LDS"
 					Case CategorieCalibrazione.LookUp2D
@@ -111,9 +111,9 @@ Partial Friend Class DisplayController
 						extension = ".DES"
 				End Select
 				selectedType = ""
-				If SelectCalibrationType(MelriZaCommonModule.FormStates(CurrentFormIndex).Base.DescriptorCategory, MelriZaCommonModule.FormStates(CurrentFormIndex).Base.Calibration1BasedIndex, extension, "", selectedType, calibrationData, CurrentFormIndex, ctrl.VarAddressAndSize.VarSource.FactoryName, "") = Windows.Forms.DialogResult.OK Then
-					MelriZaCommonModule.FormStates(CurrentFormIndex).Base.Descriptor = selectedType
-					typeRows = calibrationData.Tables("CalibrationTypes").Select("ID = '" & MelriZaCommonModule.FormStates(CurrentFormIndex).Base.Descriptor & "'")
+				If SelectCalibrationType(MelriZaCommonModule.FormStates(FormIndex).Base.DescriptorCategory, MelriZaCommonModule.FormStates(FormIndex).Base.Calibration1BasedIndex, extension, "", selectedType, calibrationData, FormIndex, ctrl.VarAddressAndSize.VarSource.FactoryName, "") = Windows.Forms.DialogResult.OK Then
+					MelriZaCommonModule.FormStates(FormIndex).Base.Descriptor = selectedType
+					typeRows = calibrationData.Tables("CalibrationTypes").Select("ID = '" & MelriZaCommonModule.FormStates(FormIndex).Base.Descriptor & "'")
 					Modified(True)
 				End If
 			End If
@@ -128,19 +128,19 @@ Partial Friend Class DisplayController
 			' relative to it.
 			baseAddress = CLng(ValTollerante_EsaDecSeparatori(CStr(typeRows(0).Item("Address")), False))
 		End If
-		tableStartAddress = MelriZaCommonModule.FormStates(CurrentFormIndex).Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue
+		tableStartAddress = MelriZaCommonModule.FormStates(FormIndex).Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue
 		' Formulas are loaded once per form. If LoadFormulas returns False the flag stays False,
 		' so the next call rebuilds the dictionary and tries again.
-		If MelriZaCommonModule.FormStates(CurrentFormIndex).FormuleCaricate = False Then
-			MelriZaCommonModule.FormStates(CurrentFormIndex).ListaVariabiliFormule = New Dictionary(Of String, CalibrationValueStructureAndContent)
-			MelriZaCommonModule.FormStates(CurrentFormIndex).FormuleCaricate = LoadFormulas(ownerForm, MelriZaCommonModule.FormStates(CurrentFormIndex).ListaVariabiliFormule, MelriZaCommonModule.FormStates(CurrentFormIndex).Base.Descriptor)
+		If MelriZaCommonModule.FormStates(FormIndex).FormuleCaricate = False Then
+			MelriZaCommonModule.FormStates(FormIndex).ListaVariabiliFormule = New Dictionary(Of String, CalibrationValueStructureAndContent)
+			MelriZaCommonModule.FormStates(FormIndex).FormuleCaricate = LoadFormulas(ownerForm, MelriZaCommonModule.FormStates(FormIndex).ListaVariabiliFormule, MelriZaCommonModule.FormStates(FormIndex).Base.Descriptor)
 		End If
 		valueRows = New DataRow() {}
 		' ELF-oriented devices match rows by FactoryName; other devices match by byte offset
 		' within the table.
 		If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get).ElfOriented Then
 			factoryName = ctrl.VarAddressAndSize.VarSource.FactoryName
-			filter = "(FactoryName='" & factoryName & "')" & " AND (" & "CalibrationTypeID='" & MelriZaCommonModule.FormStates(CurrentFormIndex).Base.Descriptor & "'" & ")"
+			filter = "(FactoryName='" & factoryName & "')" & " AND (" & "CalibrationTypeID='" & MelriZaCommonModule.FormStates(FormIndex).Base.Descriptor & "'" & ")"
 			' Only validated rows are accepted when the table carries that column.
 			If valuesTable.Columns.Contains("Validated") Then
 				filter += " AND " & "(" & "Validated" & "=true" & ")"
@@ -148,7 +148,7 @@ Partial Friend Class DisplayController
 			If valuesTable.Columns.Contains("Open") Then
 				' Only rows marked Open are accepted for encrypted devices. Unencrypted devices
 				' see every row.
-				If MelriZaCommonModule.FormStates(CurrentFormIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted Then
+				If MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted Then
 					filter += " AND " & "(" & "Open" & " = True" & ")"
 				End If
 			End If
@@ -158,9 +158,9 @@ Partial Friend Class DisplayController
 			RiduciRigheInBaseACase2(valueRows, "FactoryName", factoryName, True)
 		Else
 			offsetByte = CInt(ctrl.VarAddressAndSize.VarSource.CalibrationOffset)
-			offsetFilter = "(OffsetByte=" & offsetByte & ")" & " AND (" & "CalibrationTypeID='" & MelriZaCommonModule.FormStates(CurrentFormIndex).Base.Descriptor & "'" & ")"
+			offsetFilter = "(OffsetByte=" & offsetByte & ")" & " AND (" & "CalibrationTypeID='" & MelriZaCommonModule.FormStates(FormIndex).Base.Descriptor & "'" & ")"
 			If valuesTable.Columns.Contains("Open") Then
-				If MelriZaCommonModule.FormStates(CurrentFormIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted Then
+				If MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted Then
 					offsetFilter += " AND " & "(" & "Open" & " = True" & ")"
 				End If
 			End If
@@ -179,7 +179,7 @@ Partial Friend Class DisplayController
 		mainDevice = ""
 		baseForm = ""
 		completeForm = ""
-		AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(MelriZaCommonModule.FormStates(CurrentFormIndex).Base.DeviceCompleFileName_full, mainDevice, baseForm, completeForm)
+		AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(MelriZaCommonModule.FormStates(FormIndex).Base.DeviceCompleFileName_full, mainDevice, baseForm, completeForm)
 		ctrl.DbMis_set(mainDevice, baseForm, completeForm)
 		' Control types other than these three get only the device, address and unit settings
 		' below.
@@ -240,13 +240,13 @@ Partial Friend Class DisplayController
 					' calibrationData, so both must hold the table. The same applies to every
 					' Contains test below.
 					If valuesTable.DataSet.Tables.Contains("CalibrationFormulas") Then
-						formulaRows = calibrationData.Tables("CalibrationFormulas").Select("(" & "ID" & "='" & CStr(.Item("Var_FormulaID")) & "') AND (" & "CalibrationTypeID" & "='" & MelriZaCommonModule.FormStates(CurrentFormIndex).Base.Descriptor & "')")
+						formulaRows = calibrationData.Tables("CalibrationFormulas").Select("(" & "ID" & "='" & CStr(.Item("Var_FormulaID")) & "') AND (" & "CalibrationTypeID" & "='" & MelriZaCommonModule.FormStates(FormIndex).Base.Descriptor & "')")
 						' The formula scaling overrides the table scaling only when exactly one
 						' formula row matches this ID and calibration type.
 						If formulaRows.Length = 1 Then
 							' GetFormulaScaling writes into ctrl.DtbScaling, so the Custom copy
 							' must be taken again afterwards.
-							GetFormulaScaling(CStr(formulaRows(0).Item("Formula")), MelriZaCommonModule.FormStates(CurrentFormIndex).ListaVariabiliFormule, CInt(.Item("NByteSingleValue")), formulaParam1, formulaParam2, ctrl.DtbScaling)
+							GetFormulaScaling(CStr(formulaRows(0).Item("Formula")), MelriZaCommonModule.FormStates(FormIndex).ListaVariabiliFormule, CInt(.Item("NByteSingleValue")), formulaParam1, formulaParam2, ctrl.DtbScaling)
 							ctrl.CustomScaling = ctrl.DtbScaling.Clone
 						End If
 					End If
@@ -278,40 +278,40 @@ Partial Friend Class DisplayController
 				ctrl.DtbDescription(1) = CStr(valueRows(0).Item("DescL" & Trim(Str(1))))
 				ctrl.CustomTitle = ctrl.DtbTitle(MelriZaCommonModule.ThresholdLevel)
 				ctrl.CustomDescription = ctrl.DtbDescription(MelriZaCommonModule.ThresholdLevel)
-				MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementValuesDataRow = valuesTable.NewRow()
+				MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementValuesDataRow = valuesTable.NewRow()
 				' The form state holds a detached row with copied values rather than a reference
 				' to the row in valuesTable.
-				MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementValuesDataRow.ItemArray = CType(valueRows(0).ItemArray.Clone, Object())
+				MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementValuesDataRow.ItemArray = CType(valueRows(0).ItemArray.Clone, Object())
 				' The type decides two independent flags: whether axes come from the shared-axis
 				' table and whether the breakpoint is virtual.
 				breakpointType = CInt(valueRows(0).Item("Type"))
 				Select Case breakpointType
 					Case VariableType.PuntiAssociatiLurk, VariableType.PuntiAssociatiBP, VariableType.PuntiAssociatiBPDirect
-						MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationSharedAxesBased = True
+						MelriZaCommonModule.FormStates(FormIndex).CalibrationSharedAxesBased = True
 					Case Else
-						MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationSharedAxesBased = False
+						MelriZaCommonModule.FormStates(FormIndex).CalibrationSharedAxesBased = False
 				End Select
 				Select Case breakpointType
 					Case VariableType.BreakPoint2, VariableType.BreakPoint2Direct
-						MelriZaCommonModule.FormStates(CurrentFormIndex).VirtualBP = True
+						MelriZaCommonModule.FormStates(FormIndex).VirtualBP = True
 					Case Else
-						MelriZaCommonModule.FormStates(CurrentFormIndex).VirtualBP = False
+						MelriZaCommonModule.FormStates(FormIndex).VirtualBP = False
 				End Select
 				bpValueScalingRows = calibrationData.Tables("CalibrationScalings").Select("(" & "ID" & "='" & CStr(valueRows(0).Item("Var_ScalingID")) & "')")
 				' Var_ScalingID must match a scaling row. An empty result throws
 				' IndexOutOfRangeException here instead of returning False.
-				MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementScalingVObject = New ScaleConverter(bpValueScalingRows(0))
+				MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementScalingVObject = New ScaleConverter(bpValueScalingRows(0))
 				If valuesTable.DataSet.Tables.Contains("CalibrationFormulas") Then
-					bpValueFormulaRows = calibrationData.Tables("CalibrationFormulas").Select("(" & "ID" & "='" & CStr(valueRows(0).Item("Var_FormulaID")) & "') AND (" & "CalibrationTypeID" & "='" & MelriZaCommonModule.FormStates(CurrentFormIndex).Base.Descriptor & "')")
+					bpValueFormulaRows = calibrationData.Tables("CalibrationFormulas").Select("(" & "ID" & "='" & CStr(valueRows(0).Item("Var_FormulaID")) & "') AND (" & "CalibrationTypeID" & "='" & MelriZaCommonModule.FormStates(FormIndex).Base.Descriptor & "')")
 					If bpValueFormulaRows.Length = 1 Then
-						MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementFormulaVDataRow = calibrationData.Tables("CalibrationFormulas").NewRow
-						MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementFormulaVDataRow.ItemArray = CType(bpValueFormulaRows(0).ItemArray.Clone, Object())
+						MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementFormulaVDataRow = calibrationData.Tables("CalibrationFormulas").NewRow
+						MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementFormulaVDataRow.ItemArray = CType(bpValueFormulaRows(0).ItemArray.Clone, Object())
 						bpValueScaling = New ScaleConverter
-						GetFormulaScaling(CStr(bpValueFormulaRows(0).Item("Formula")), MelriZaCommonModule.FormStates(CurrentFormIndex).ListaVariabiliFormule, CInt(MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementValuesDataRow.Item("NByteSingleValue")), bpValueParam1, bpValueParam2, bpValueScaling)
+						GetFormulaScaling(CStr(bpValueFormulaRows(0).Item("Formula")), MelriZaCommonModule.FormStates(FormIndex).ListaVariabiliFormule, CInt(MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementValuesDataRow.Item("NByteSingleValue")), bpValueParam1, bpValueParam2, bpValueScaling)
 						' The converter built just above is never Nothing, so a single matching
 						' formula always replaces the table scaling.
-						If MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementScalingVObject IsNot Nothing Then
-							MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementScalingVObject = bpValueScaling.Clone
+						If MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementScalingVObject IsNot Nothing Then
+							MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementScalingVObject = bpValueScaling.Clone
 						End If
 					End If
 				End If
@@ -320,12 +320,12 @@ Partial Friend Class DisplayController
 					' The increment row is kept only on a unique match; otherwise the previous
 					' increment row stays in the form state.
 					If bpIncrementRows.Length = 1 Then
-						MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementIncrementVDataRow = calibrationData.Tables("Increments").NewRow
-						MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementIncrementVDataRow.ItemArray = CType(bpIncrementRows(0).ItemArray.Clone, Object())
+						MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementIncrementVDataRow = calibrationData.Tables("Increments").NewRow
+						MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementIncrementVDataRow.ItemArray = CType(bpIncrementRows(0).ItemArray.Clone, Object())
 					End If
 				End If
 				prefix = "BreakPoint1_"
-				If MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationSharedAxesBased = True Then
+				If MelriZaCommonModule.FormStates(FormIndex).CalibrationSharedAxesBased = True Then
 					bpSharedAxisRows = New DataRow() {}
 					' Shared axes are found by the breakpoint's FactoryName. With no match the
 					' call returns False after the value, formula and increment state above has
@@ -334,31 +334,31 @@ Partial Friend Class DisplayController
 					If bpSharedAxisRows.Length = 0 Then
 						Return False
 					End If
-					MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp1DataRow = valuesTable.NewRow
-					CopyMatchingColumns(bpSharedAxisRows(0), MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp1DataRow)
-					MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp1Prefix = "BreakPoint1_"
+					MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp1DataRow = valuesTable.NewRow
+					CopyMatchingColumns(bpSharedAxisRows(0), MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp1DataRow)
+					MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp1Prefix = "BreakPoint1_"
 				Else
-					MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp1DataRow = valuesTable.NewRow
+					MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp1DataRow = valuesTable.NewRow
 					' Without shared axes the axis data lives in the variable row itself, read
 					' later through the BreakPoint1_ prefix.
-					MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp1DataRow.ItemArray = CType(MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementValuesDataRow.ItemArray.Clone, Object())
-					MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp1Prefix = "BreakPoint1_"
+					MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp1DataRow.ItemArray = CType(MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementValuesDataRow.ItemArray.Clone, Object())
+					MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp1Prefix = "BreakPoint1_"
 				End If
 				' For a virtual breakpoint the axis scaling is not loaded at all. Scaling1Object
 				' keeps whatever an earlier call left, unlike the map branch, which sets a fixed
 				' converter.
-				If MelriZaCommonModule.FormStates(CurrentFormIndex).VirtualBP = False Then
-					bpAxisScalingRows = calibrationData.Tables("CalibrationScalings").Select("(" & "ID" & "='" & CStr(MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp1DataRow.Item(MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp1Prefix & "ScalingID")) & "')")
-					MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementScaling1Object = New ScaleConverter(bpAxisScalingRows(0))
+				If MelriZaCommonModule.FormStates(FormIndex).VirtualBP = False Then
+					bpAxisScalingRows = calibrationData.Tables("CalibrationScalings").Select("(" & "ID" & "='" & CStr(MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp1DataRow.Item(MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp1Prefix & "ScalingID")) & "')")
+					MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementScaling1Object = New ScaleConverter(bpAxisScalingRows(0))
 					If valuesTable.DataSet.Tables.Contains("CalibrationFormulas") Then
-						bpAxisFormulaRows = calibrationData.Tables("CalibrationFormulas").Select("(" & "ID" & "='" & CStr(MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp1DataRow.Item(MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp1Prefix & "FormulaID")) & "') AND (" & "CalibrationTypeID" & "='" & MelriZaCommonModule.FormStates(CurrentFormIndex).Base.Descriptor & "')")
+						bpAxisFormulaRows = calibrationData.Tables("CalibrationFormulas").Select("(" & "ID" & "='" & CStr(MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp1DataRow.Item(MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp1Prefix & "FormulaID")) & "') AND (" & "CalibrationTypeID" & "='" & MelriZaCommonModule.FormStates(FormIndex).Base.Descriptor & "')")
 						If bpAxisFormulaRows.Length = 1 Then
-							MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementFormula1DataRow = calibrationData.Tables("CalibrationFormulas").NewRow
-							MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementFormula1DataRow.ItemArray = CType(bpAxisFormulaRows(0).ItemArray.Clone, Object())
+							MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementFormula1DataRow = calibrationData.Tables("CalibrationFormulas").NewRow
+							MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementFormula1DataRow.ItemArray = CType(bpAxisFormulaRows(0).ItemArray.Clone, Object())
 							bpAxisScaling = New ScaleConverter
-							GetFormulaScaling(CStr(bpAxisFormulaRows(0).Item("Formula")), MelriZaCommonModule.FormStates(CurrentFormIndex).ListaVariabiliFormule, CInt(MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp1DataRow.Item("NByteSingleValue")), bpAxisParam1, bpAxisParam2, bpAxisScaling)
-							If MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementScaling1Object IsNot Nothing Then
-								MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementScaling1Object = bpAxisScaling.Clone
+							GetFormulaScaling(CStr(bpAxisFormulaRows(0).Item("Formula")), MelriZaCommonModule.FormStates(FormIndex).ListaVariabiliFormule, CInt(MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp1DataRow.Item("NByteSingleValue")), bpAxisParam1, bpAxisParam2, bpAxisScaling)
+							If MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementScaling1Object IsNot Nothing Then
+								MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementScaling1Object = bpAxisScaling.Clone
 							End If
 						End If
 					End If
@@ -370,32 +370,32 @@ Partial Friend Class DisplayController
 				ctrl.DtbDescription(1) = CStr(valueRows(0).Item("DescL" & Trim(Str(1))))
 				ctrl.CustomTitle = ctrl.DtbTitle(MelriZaCommonModule.ThresholdLevel)
 				ctrl.CustomDescription = ctrl.DtbDescription(MelriZaCommonModule.ThresholdLevel)
-				MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementValuesDataRow = valuesTable.NewRow()
-				MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementValuesDataRow.ItemArray = CType(valueRows(0).ItemArray.Clone, Object())
+				MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementValuesDataRow = valuesTable.NewRow()
+				MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementValuesDataRow.ItemArray = CType(valueRows(0).ItemArray.Clone, Object())
 				mapType = CInt(valueRows(0).Item("Type"))
 				Select Case mapType
 					Case VariableType.MappaPuntiAssociatiCDS, VariableType.MappaPuntiAssociatiDirectCDS, VariableType.MappaPuntiAssociatiDirectCDSLurk
-						MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationSharedAxesBased = True
+						MelriZaCommonModule.FormStates(FormIndex).CalibrationSharedAxesBased = True
 					Case Else
-						MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationSharedAxesBased = False
+						MelriZaCommonModule.FormStates(FormIndex).CalibrationSharedAxesBased = False
 				End Select
 				Select Case mapType
 					Case VariableType.BreakPoint3CDS, VariableType.BreakPoint3CDSLurk
-						MelriZaCommonModule.FormStates(CurrentFormIndex).VirtualBP = True
+						MelriZaCommonModule.FormStates(FormIndex).VirtualBP = True
 					Case Else
-						MelriZaCommonModule.FormStates(CurrentFormIndex).VirtualBP = False
+						MelriZaCommonModule.FormStates(FormIndex).VirtualBP = False
 				End Select
 				mapValueScalingRows = calibrationData.Tables("CalibrationScalings").Select("(" & "ID" & "='" & CStr(valueRows(0).Item("Var_ScalingID")) & "')")
-				MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementScalingVObject = New ScaleConverter(mapValueScalingRows(0))
+				MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementScalingVObject = New ScaleConverter(mapValueScalingRows(0))
 				If valuesTable.DataSet.Tables.Contains("CalibrationFormulas") Then
-					mapValueFormulaRows = calibrationData.Tables("CalibrationFormulas").Select("(" & "ID" & "='" & CStr(valueRows(0).Item("Var_FormulaID")) & "') AND (" & "CalibrationTypeID" & "='" & MelriZaCommonModule.FormStates(CurrentFormIndex).Base.Descriptor & "')")
+					mapValueFormulaRows = calibrationData.Tables("CalibrationFormulas").Select("(" & "ID" & "='" & CStr(valueRows(0).Item("Var_FormulaID")) & "') AND (" & "CalibrationTypeID" & "='" & MelriZaCommonModule.FormStates(FormIndex).Base.Descriptor & "')")
 					If mapValueFormulaRows.Length = 1 Then
-						MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementFormulaVDataRow = calibrationData.Tables("CalibrationFormulas").NewRow
-						MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementFormulaVDataRow.ItemArray = CType(mapValueFormulaRows(0).ItemArray.Clone, Object())
+						MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementFormulaVDataRow = calibrationData.Tables("CalibrationFormulas").NewRow
+						MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementFormulaVDataRow.ItemArray = CType(mapValueFormulaRows(0).ItemArray.Clone, Object())
 						mapValueScaling = New ScaleConverter
-						GetFormulaScaling(CStr(mapValueFormulaRows(0).Item("Formula")), MelriZaCommonModule.FormStates(CurrentFormIndex).ListaVariabiliFormule, CInt(MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementValuesDataRow.Item("NByteSingleValue")), mapValueParam1, mapValueParam2, mapValueScaling)
-						If MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementScalingVObject IsNot Nothing Then
-							MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementScalingVObject = mapValueScaling.Clone
+						GetFormulaScaling(CStr(mapValueFormulaRows(0).Item("Formula")), MelriZaCommonModule.FormStates(FormIndex).ListaVariabiliFormule, CInt(MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementValuesDataRow.Item("NByteSingleValue")), mapValueParam1, mapValueParam2, mapValueScaling)
+						If MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementScalingVObject IsNot Nothing Then
+							MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementScalingVObject = mapValueScaling.Clone
 						End If
 					End If
 				End If
@@ -405,12 +405,12 @@ Partial Friend Class DisplayController
 					If StringaNonNull(valueRows(0).Item("Var_IncrementID")) <> "" Then
 						mapIncrementRows = calibrationData.Tables("Increments").Select("(" & "ID" & "='" & CStr(valueRows(0).Item("Var_IncrementID")) & "')")
 						If mapIncrementRows.Length = 1 Then
-							MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementIncrementVDataRow = calibrationData.Tables("Increments").NewRow
-							MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementIncrementVDataRow.ItemArray = CType(mapIncrementRows(0).ItemArray.Clone, Object())
+							MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementIncrementVDataRow = calibrationData.Tables("Increments").NewRow
+							MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementIncrementVDataRow.ItemArray = CType(mapIncrementRows(0).ItemArray.Clone, Object())
 						End If
 					End If
 				End If
-				If MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationSharedAxesBased = True Then
+				If MelriZaCommonModule.FormStates(FormIndex).CalibrationSharedAxesBased = True Then
 					mapAxis1SharedRows = New DataRow() {}
 					' Each axis is resolved separately. A miss on either one returns False with
 					' earlier axis state already stored.
@@ -418,66 +418,66 @@ Partial Friend Class DisplayController
 					If mapAxis1SharedRows.Length = 0 Then
 						Return False
 					End If
-					MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp1DataRow = valuesTable.NewRow
-					CopyMatchingColumns(mapAxis1SharedRows(0), MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp1DataRow)
-					MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp1Prefix = "BreakPoint1_"
+					MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp1DataRow = valuesTable.NewRow
+					CopyMatchingColumns(mapAxis1SharedRows(0), MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp1DataRow)
+					MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp1Prefix = "BreakPoint1_"
 				Else
-					MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp1DataRow = valuesTable.NewRow
-					MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp1DataRow.ItemArray = CType(MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementValuesDataRow.ItemArray.Clone, Object())
-					MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp1Prefix = "BreakPoint1_"
+					MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp1DataRow = valuesTable.NewRow
+					MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp1DataRow.ItemArray = CType(MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementValuesDataRow.ItemArray.Clone, Object())
+					MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp1Prefix = "BreakPoint1_"
 				End If
-				If MelriZaCommonModule.FormStates(CurrentFormIndex).VirtualBP = False Then
-					mapAxis1ScalingRows = calibrationData.Tables("CalibrationScalings").Select("(" & "ID" & "='" & CStr(MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp1DataRow.Item(MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp1Prefix & "ScalingID")) & "')")
-					MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementScaling1Object = New ScaleConverter(mapAxis1ScalingRows(0))
+				If MelriZaCommonModule.FormStates(FormIndex).VirtualBP = False Then
+					mapAxis1ScalingRows = calibrationData.Tables("CalibrationScalings").Select("(" & "ID" & "='" & CStr(MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp1DataRow.Item(MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp1Prefix & "ScalingID")) & "')")
+					MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementScaling1Object = New ScaleConverter(mapAxis1ScalingRows(0))
 					If valuesTable.DataSet.Tables.Contains("CalibrationFormulas") Then
-						mapAxis1FormulaRows = calibrationData.Tables("CalibrationFormulas").Select("(" & "ID" & "='" & CStr(MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp1DataRow.Item(MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp1Prefix & "FormulaID")) & "') AND (" & "CalibrationTypeID" & "='" & MelriZaCommonModule.FormStates(CurrentFormIndex).Base.Descriptor & "')")
+						mapAxis1FormulaRows = calibrationData.Tables("CalibrationFormulas").Select("(" & "ID" & "='" & CStr(MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp1DataRow.Item(MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp1Prefix & "FormulaID")) & "') AND (" & "CalibrationTypeID" & "='" & MelriZaCommonModule.FormStates(FormIndex).Base.Descriptor & "')")
 						If mapAxis1FormulaRows.Length = 1 Then
-							MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementFormula1DataRow = calibrationData.Tables("CalibrationFormulas").NewRow
-							MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementFormula1DataRow.ItemArray = CType(mapAxis1FormulaRows(0).ItemArray.Clone, Object())
+							MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementFormula1DataRow = calibrationData.Tables("CalibrationFormulas").NewRow
+							MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementFormula1DataRow.ItemArray = CType(mapAxis1FormulaRows(0).ItemArray.Clone, Object())
 							mapAxis1Scaling = New ScaleConverter
-							GetFormulaScaling(CStr(mapAxis1FormulaRows(0).Item("Formula")), MelriZaCommonModule.FormStates(CurrentFormIndex).ListaVariabiliFormule, CInt(MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp1DataRow.Item("NByteSingleValue")), mapAxis1Param1, mapAxis1Param2, mapAxis1Scaling)
-							If MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementScaling1Object IsNot Nothing Then
-								MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementScaling1Object = mapAxis1Scaling.Clone
+							GetFormulaScaling(CStr(mapAxis1FormulaRows(0).Item("Formula")), MelriZaCommonModule.FormStates(FormIndex).ListaVariabiliFormule, CInt(MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp1DataRow.Item("NByteSingleValue")), mapAxis1Param1, mapAxis1Param2, mapAxis1Scaling)
+							If MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementScaling1Object IsNot Nothing Then
+								MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementScaling1Object = mapAxis1Scaling.Clone
 							End If
 						End If
 					End If
 				Else
 					' A virtual axis gets this fixed converter instead of a scaling-table lookup.
-					MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementScaling1Object = New ScaleConverter(1, 0, 0, 1, 1, 0, 1, 0, 0, 0, 0)
+					MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementScaling1Object = New ScaleConverter(1, 0, 0, 1, 1, 0, 1, 0, 0, 0, 0)
 				End If
-				If MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationSharedAxesBased = True Then
+				If MelriZaCommonModule.FormStates(FormIndex).CalibrationSharedAxesBased = True Then
 					mapAxis2SharedRows = New DataRow() {}
 					mapAxis2SharedRows = calibrationData.Tables("CalibrationSharedAxes").Select("FactoryName='" & CStr(valueRows(0).Item("BreakPoint2_FactoryName")) & "'")
 					If mapAxis2SharedRows.Length = 0 Then
 						Return False
 					End If
-					MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp2DataRow = valuesTable.NewRow
-					CopyMatchingColumns(mapAxis2SharedRows(0), MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp2DataRow)
+					MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp2DataRow = valuesTable.NewRow
+					CopyMatchingColumns(mapAxis2SharedRows(0), MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp2DataRow)
 					' A shared-axis row is read with the BreakPoint1_ prefix for either axis. Only
 					' the inline layout uses BreakPoint2_.
-					MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp2Prefix = "BreakPoint1_"
+					MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp2Prefix = "BreakPoint1_"
 				Else
-					MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp2DataRow = valuesTable.NewRow
-					MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp2DataRow.ItemArray = CType(MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementValuesDataRow.ItemArray.Clone, Object())
-					MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp2Prefix = "BreakPoint2_"
+					MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp2DataRow = valuesTable.NewRow
+					MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp2DataRow.ItemArray = CType(MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementValuesDataRow.ItemArray.Clone, Object())
+					MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp2Prefix = "BreakPoint2_"
 				End If
-				If MelriZaCommonModule.FormStates(CurrentFormIndex).VirtualBP = False Then
-					mapAxis2ScalingRows = calibrationData.Tables("CalibrationScalings").Select("(" & "ID" & "='" & CStr(MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp2DataRow.Item(MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp2Prefix & "ScalingID")) & "')")
-					MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementScaling2Object = New ScaleConverter(mapAxis2ScalingRows(0))
+				If MelriZaCommonModule.FormStates(FormIndex).VirtualBP = False Then
+					mapAxis2ScalingRows = calibrationData.Tables("CalibrationScalings").Select("(" & "ID" & "='" & CStr(MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp2DataRow.Item(MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp2Prefix & "ScalingID")) & "')")
+					MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementScaling2Object = New ScaleConverter(mapAxis2ScalingRows(0))
 					If valuesTable.DataSet.Tables.Contains("CalibrationFormulas") Then
-						mapAxis2FormulaRows = calibrationData.Tables("CalibrationFormulas").Select("(" & "ID" & "='" & CStr(MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp2DataRow.Item(MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp2Prefix & "FormulaID")) & "') AND (" & "CalibrationTypeID" & "='" & MelriZaCommonModule.FormStates(CurrentFormIndex).Base.Descriptor & "')")
+						mapAxis2FormulaRows = calibrationData.Tables("CalibrationFormulas").Select("(" & "ID" & "='" & CStr(MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp2DataRow.Item(MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp2Prefix & "FormulaID")) & "') AND (" & "CalibrationTypeID" & "='" & MelriZaCommonModule.FormStates(FormIndex).Base.Descriptor & "')")
 						If mapAxis2FormulaRows.Length = 1 Then
-							MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementFormula2DataRow = calibrationData.Tables("CalibrationFormulas").NewRow
-							MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementFormula2DataRow.ItemArray = CType(mapAxis2FormulaRows(0).ItemArray.Clone, Object())
+							MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementFormula2DataRow = calibrationData.Tables("CalibrationFormulas").NewRow
+							MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementFormula2DataRow.ItemArray = CType(mapAxis2FormulaRows(0).ItemArray.Clone, Object())
 							Dim mapAxis2Scaling As New ScaleConverter
-							GetFormulaScaling(CStr(mapAxis2FormulaRows(0).Item("Formula")), MelriZaCommonModule.FormStates(CurrentFormIndex).ListaVariabiliFormule, CInt(MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementBp2DataRow.Item("NByteSingleValue")), mapAxis2Param1, mapAxis2Param2, mapAxis2Scaling)
-							If MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementScaling2Object IsNot Nothing Then
-								MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementScaling2Object = mapAxis2Scaling.Clone
+							GetFormulaScaling(CStr(mapAxis2FormulaRows(0).Item("Formula")), MelriZaCommonModule.FormStates(FormIndex).ListaVariabiliFormule, CInt(MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementBp2DataRow.Item("NByteSingleValue")), mapAxis2Param1, mapAxis2Param2, mapAxis2Scaling)
+							If MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementScaling2Object IsNot Nothing Then
+								MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementScaling2Object = mapAxis2Scaling.Clone
 							End If
 						End If
 					End If
 				Else
-					MelriZaCommonModule.FormStates(CurrentFormIndex).CalibrationArrayElementScaling2Object = New ScaleConverter(1, 0, 0, 1, 1, 0, 1, 0, 0, 0, 0)
+					MelriZaCommonModule.FormStates(FormIndex).CalibrationArrayElementScaling2Object = New ScaleConverter(1, 0, 0, 1, 1, 0, 1, 0, 0, 0, 0)
 				End If
 		End Select
 		If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get).ElfOriented Then

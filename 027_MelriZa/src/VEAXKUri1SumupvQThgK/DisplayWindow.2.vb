@@ -26,7 +26,7 @@ Partial Friend Class DisplayController
             Case "WINEDITOR_POPUP_PROPERTIES"
                 ' Properties are only shown in edit mode, so edit mode is switched on first if it
                 ' is off. It is never switched off here.
-                If MelriZaCommonModule.FormStates(WindowIndex).Modifica_Abilitata = False Then ToggleEditMode()
+                If MelriZaCommonModule.FormStates(FormIndex).Modifica_Abilitata = False Then ToggleEditMode()
 
                 RefreshSelection(2, False)
 
@@ -34,7 +34,7 @@ Partial Friend Class DisplayController
                 EditRgbColor()
 
             Case "WINEDITOR_POPUP_SELECTALL"
-                For Each item As CtrlWinClass In MelriZaCommonModule.ControlCache(WindowIndex).Values
+                For Each item As CtrlWinClass In MelriZaCommonModule.ControlCache(FormIndex).Values
                     item.Selected = True
                 Next
                 RefreshSelection(3, False)
@@ -58,7 +58,7 @@ Partial Friend Class DisplayController
                     Case Else
                         referenceName = qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
                 End Select
-                For Each item As CtrlWinClass In MelriZaCommonModule.ControlCache(WindowIndex).Values
+                For Each item As CtrlWinClass In MelriZaCommonModule.ControlCache(FormIndex).Values
                     Dim itemName As String = ""
                     Select Case item.tipo
 
@@ -140,14 +140,14 @@ Partial Friend Class DisplayController
             Case "WINEDITOR_POPUP_ENABLE"
                 ToggleEditMode()
             Case "WINEDITOR_POPUP_SEND_TO_CHART"
-                ChartPane.RefreshModeDisplay(True, MelriZaCommonModule.FormStates(WindowIndex).Multiple_Track)
+                ChartPane.RefreshModeDisplay(True, MelriZaCommonModule.FormStates(FormIndex).Multiple_Track)
 
 
             Case "WINEDITOR_POPUP_LOGENABLE"
                 UpdateStatusStrip()
 
             Case "WINEDITOR_POPUP_INFO"
-                App.DeviceStatus.CalibrationTools.BuildReportLines(WindowIndex)
+                App.DeviceStatus.CalibrationTools.BuildReportLines(FormIndex)
                 ' The earlier modal flag is restored rather than cleared, so a dialog opened while
                 ' another is modal leaves the flag set.
                 Dim previousModal As Boolean = AppContext.AppContext.IsModalOpen
@@ -159,7 +159,7 @@ Partial Friend Class DisplayController
                 Dim previousModal As Boolean = AppContext.AppContext.IsModalOpen
                 AppContext.AppContext.IsModalOpen = True
                 With New MelriZa.frmWprop
-                    .windowindex = WindowIndex
+                    .windowindex = FormIndex
                     .ShowDialog(My.Forms.frmMDI)
                 End With
                 AppContext.AppContext.IsModalOpen = previousModal
@@ -167,8 +167,8 @@ Partial Friend Class DisplayController
             Case "WINEDITOR_POPUP_SORT"
                 ' Sorting needs at least two updatable items. The order is renumbered before the
                 ' dialog opens so the dialog sees consecutive positions.
-                If App.DeviceStatus.CalibrationTools.CountActiveUpdatableControls(WindowIndex) >= 2 Then
-                    App.DeviceStatus.CalibrationTools.RenumberControlsOrder(WindowIndex)
+                If App.DeviceStatus.CalibrationTools.CountActiveUpdatableControls(FormIndex) >= 2 Then
+                    App.DeviceStatus.CalibrationTools.RenumberControlsOrder(FormIndex)
                     Dim previousModal As Boolean = AppContext.AppContext.IsModalOpen
                     AppContext.AppContext.IsModalOpen = True
                     My.Forms.frmChannelSort.ShowDialog(My.Forms.frmMDI)
@@ -180,18 +180,18 @@ Partial Friend Class DisplayController
                         RefreshSelection(3, False)
                     End If
                     ' The strip chart is re-entered so its tracks follow the new order.
-                    If MelriZaCommonModule.FormStates(WindowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then ChartPane.EnterDisplayMode(False, MelriZaCommonModule.FormStates(WindowIndex).Multiple_Track)
-                    If MelriZaCommonModule.FormStates(WindowIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(MelriZaCommonModule.ItemControllers(WindowIndex).IsFlagged)
+                    If MelriZaCommonModule.FormStates(FormIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then ChartPane.EnterDisplayMode(False, MelriZaCommonModule.FormStates(FormIndex).Multiple_Track)
+                    If MelriZaCommonModule.FormStates(FormIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(MelriZaCommonModule.ItemControllers(FormIndex).IsFlagged)
                 End If
 
             Case "WINEDITOR_POPUP_SAVE"
-                App.DeviceStatus.CalibrationTools.OpenOrSaveDatabase(WindowIndex, False, False)
+                App.DeviceStatus.CalibrationTools.OpenOrSaveDatabase(FormIndex, False, False)
 
             Case "WINEDITOR_POPUP_SAVE_AS"
-                App.DeviceStatus.CalibrationTools.OpenOrSaveDatabase(WindowIndex, False, True)
+                App.DeviceStatus.CalibrationTools.OpenOrSaveDatabase(FormIndex, False, True)
 
             Case "WINEDITOR_POPUP_SAVE_AND_FREEZE"
-                App.DeviceStatus.CalibrationTools.OpenOrSaveDatabase(WindowIndex, True, False)
+                App.DeviceStatus.CalibrationTools.OpenOrSaveDatabase(FormIndex, True, False)
 
 
             Case "WINEDITOR_POPUP_EXIT"
@@ -205,7 +205,7 @@ Partial Friend Class DisplayController
     ''' whole selection. In calibration mode the remaining items are then restacked in one column.
     ''' </summary>
     Public Sub ArrangeCalibrationItems()
-        For Each item As CtrlWinClass In MelriZaCommonModule.ControlCache(WindowIndex).Values
+        For Each item As CtrlWinClass In MelriZaCommonModule.ControlCache(FormIndex).Values
             Select Case item.tipo
                 Case enumDisplayObjectType.TIPO_CALIBRATION_CURVE, enumDisplayObjectType.TIPO_CALIBRATION_MAP
                     item.Selected = True
@@ -216,7 +216,7 @@ Partial Friend Class DisplayController
         If Not HasSelection() Then
         Else
             RemoveSelectedControls()
-            App.DeviceStatus.CalibrationTools.UpdateCommunicationEnabled(WindowIndex)
+            App.DeviceStatus.CalibrationTools.UpdateCommunicationEnabled(FormIndex)
             App.KnobControl.KnobController.HandleKnobLinkState()
             UpdateStatusItems()
             App.DeviceStatus.CalibrationTools.SelectLearnDatabase()
@@ -224,12 +224,12 @@ Partial Friend Class DisplayController
             App.DeviceStatus.CalibrationTools.UpdateSamplingCheckbox()
             App.DeviceStatus.CalibrationTools.UpdateEngineCheckbox()
             Modified(True)
-            If MelriZaCommonModule.FormStates(WindowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+            If MelriZaCommonModule.FormStates(FormIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
                 Dim posY As Integer = 0
                 Dim column As Integer = 0
                 Dim startY As Integer = posY
                 Dim maxWidth As Integer = 0
-                For Each item As CtrlWinClass In MelriZaCommonModule.ControlCache(WindowIndex).Values
+                For Each item As CtrlWinClass In MelriZaCommonModule.ControlCache(FormIndex).Values
                     ' The column is always 0 here, so every item goes to x = 0.
                     If item.posx <> column * AppContext.AppContext.GridStep Then item.posx = column * AppContext.AppContext.GridStep
                     If item.posy <> posY * AppContext.AppContext.GridStep Then item.posy = posY * AppContext.AppContext.GridStep
@@ -250,7 +250,7 @@ Partial Friend Class DisplayController
             End If
         End If
         ' The log state is refreshed after any change to the item set.
-        If MelriZaCommonModule.FormStates(WindowIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(MelriZaCommonModule.ItemControllers(WindowIndex).IsFlagged)
+        If MelriZaCommonModule.FormStates(FormIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(MelriZaCommonModule.ItemControllers(FormIndex).IsFlagged)
         RefreshSelection(3, False)
     End Sub
 
@@ -260,7 +260,7 @@ Partial Friend Class DisplayController
     ''' </summary>
     Public Sub RedoAndFocus()
         Redo()
-        If MelriZaCommonModule.FormStates(WindowIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(MelriZaCommonModule.ItemControllers(WindowIndex).IsFlagged)
+        If MelriZaCommonModule.FormStates(FormIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(MelriZaCommonModule.ItemControllers(FormIndex).IsFlagged)
         ContentPanel.Focus()
     End Sub
 
@@ -269,7 +269,7 @@ Partial Friend Class DisplayController
     ''' </summary>
     Public Sub ReloadAndFocus()
         Undo()
-        If MelriZaCommonModule.FormStates(WindowIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(MelriZaCommonModule.ItemControllers(WindowIndex).IsFlagged)
+        If MelriZaCommonModule.FormStates(FormIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(MelriZaCommonModule.ItemControllers(FormIndex).IsFlagged)
 
         ContentPanel.Focus()
 
@@ -277,14 +277,14 @@ Partial Friend Class DisplayController
     End Sub
 
     Public Function HasItems() As Boolean
-        Return MelriZaCommonModule.ControlCache(WindowIndex).Values.Count > 0
+        Return MelriZaCommonModule.ControlCache(FormIndex).Values.Count > 0
     End Function
 
     ''' <summary>
     ''' Text items never count. Other items count only with a non-empty DbMisCompleto.
     ''' </summary>
     Public Function HasNamedItems() As Boolean
-        For Each item As CtrlWinClass In MelriZaCommonModule.ControlCache(WindowIndex).Values
+        For Each item As CtrlWinClass In MelriZaCommonModule.ControlCache(FormIndex).Values
             If item.tipo <> enumDisplayObjectType.TIPO_TESTO AndAlso item.DbMisCompleto_get <> "" Then Return True
         Next
         Return False
@@ -294,7 +294,7 @@ Partial Friend Class DisplayController
     ''' Only selected items are checked. It returns False when nothing is selected.
     ''' </summary>
     Public Function IsAnySelectedOfType(ByVal tipo As Integer) As Boolean
-        For Each item As CtrlWinClass In MelriZaCommonModule.ControlCache(WindowIndex).Values
+        For Each item As CtrlWinClass In MelriZaCommonModule.ControlCache(FormIndex).Values
             If item.Selected Then
                 If item.tipo = tipo Then Return True
             End If

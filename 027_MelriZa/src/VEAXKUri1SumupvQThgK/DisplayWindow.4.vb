@@ -162,7 +162,7 @@ Partial Friend Class DisplayController
         ElseIf _fallbackScreen IsNot Nothing Then
             Dim foundBar As DevComponents.DotNetBar.Bar = Nothing
             ' The Exit For below leaves only the items loop. The bar and container loops keep
-            ' going, so if several Document bars hold this WindowIndex, the last one found is the
+            ' going, so if several Document bars hold this FormIndex, the last one found is the
             ' one closed.
             For Each container As UserControlTabContainer In MelriZaCommonModule.TabContainers
                 For Each dockBar As DevComponents.DotNetBar.Bar In container.GetBarManager().Bars
@@ -171,7 +171,7 @@ Partial Friend Class DisplayController
                             ' Every item in a Document bar must be a DockContainerItem whose
                             ' Control is a ScreenContent, otherwise the cast throws.
                             Dim index As Integer = CType(CType(item, DevComponents.DotNetBar.DockContainerItem).Control, ScreenContent).GetwindowIndex()
-                            If index = WindowIndex Then
+                            If index = FormIndex Then
                                 Try
                                     foundBar = dockBar
                                     Exit For
@@ -264,16 +264,16 @@ Partial Friend Class DisplayController
     Private Sub OnScreenResize(ByVal sender As Object, ByVal e As EventArgs)
         ' A tab page has no ResizeBegin/ResizeEnd, so each resize runs the begin and end handlers
         ' back to back. Form mode wires those to the same two methods.
-        MelriZaCommonModule.ItemControllers(WindowIndex).OnActivated(sender, e)
-        MelriZaCommonModule.ItemControllers(WindowIndex).OnDeactivated(sender, e)
+        MelriZaCommonModule.ItemControllers(FormIndex).OnActivated(sender, e)
+        MelriZaCommonModule.ItemControllers(FormIndex).OnDeactivated(sender, e)
     End Sub
 
     Public Function ResolveKind() As App.DeviceStatus.CalibrationTools.LoadStatus
         Dim kind As App.DeviceStatus.CalibrationTools.LoadStatus = App.DeviceStatus.CalibrationTools.LoadStatus.None
-        ' Or and And do not short-circuit, so both sides always run and FormStates(WindowIndex)
+        ' Or and And do not short-circuit, so both sides always run and FormStates(FormIndex)
         ' must exist even when the first test fails. In VB a Nothing PageKey also compares equal
         ' to "". The result is Loaded only when RealChild is set.
-        If (MelriZaCommonModule.LastErrorCode = 1 Or PageKey = "") And MelriZaCommonModule.FormStates(WindowIndex).RealChild Then kind = App.DeviceStatus.CalibrationTools.LoadStatus.Loaded
+        If (MelriZaCommonModule.LastErrorCode = 1 Or PageKey = "") And MelriZaCommonModule.FormStates(FormIndex).RealChild Then kind = App.DeviceStatus.CalibrationTools.LoadStatus.Loaded
         Return kind
     End Function
 
@@ -289,21 +289,21 @@ Partial Friend Class DisplayController
     Public Sub ApplyIcon()
         If ChildForm IsNot Nothing Then
             If Not CalibrationData.ActiveWindowProvider.IsMetroStyle Then
-                ' The icon goes to the form held in AppContext.ChildForms at WindowIndex, not to
+                ' The icon goes to the form held in AppContext.ChildForms at FormIndex, not to
                 ' ChildForm itself.
-                CType(AppContext.AppContext.ChildForms(WindowIndex), ChildForm_NATIVE).Icon = WindowIcon
+                CType(AppContext.AppContext.ChildForms(FormIndex), ChildForm_NATIVE).Icon = WindowIcon
             Else
-                CType(AppContext.AppContext.ChildForms(WindowIndex), ChildForm_METRO).Icon = WindowIcon
+                CType(AppContext.AppContext.ChildForms(FormIndex), ChildForm_METRO).Icon = WindowIcon
             End If
         Else
             Try
                 Dim page As UserControlTabContainer = App.DeviceStatus.CalibrationTools.FindPageByKey(PageKey)
                 If page IsNot Nothing Then
-                    Dim dockBar As DevComponents.DotNetBar.Bar = page.GetBarFromWindowIndex(WindowIndex)
+                    Dim dockBar As DevComponents.DotNetBar.Bar = page.GetBarFromWindowIndex(FormIndex)
                     ' The back colour is assigned only when it differs, which avoids a needless
                     ' repaint.
                     If dockBar.BackColor <> SystemColors.Control Then dockBar.BackColor = SystemColors.Control
-                    Dim dockItem As DevComponents.DotNetBar.DockContainerItem = page.GetDockItemFromWindowIndex(WindowIndex)
+                    Dim dockItem As DevComponents.DotNetBar.DockContainerItem = page.GetDockItemFromWindowIndex(FormIndex)
                     dockItem.Icon = WindowIcon
                     dockItem.Refresh()
                 End If
@@ -390,7 +390,7 @@ Partial Friend Class DisplayController
 
     Private Sub ReportErrorReason(ByVal ctrl As TalvaLor.CtrlWinClass)
         Dim text As String = ctrl.CustomDescription
-        Dim reason As TalvaLor.DisplayErrorReason = ctrl.NoCommunicationDictionaryID(MelriZaCommonModule.IsGridVisible, ApplicationRuntime.PollingModule.IsCalibrationRunning, AppContext.AppContext.CommunicationStatus(0), MelriZaCommonModule.FormStates(WindowIndex).Base.Parola_Ok)
+        Dim reason As TalvaLor.DisplayErrorReason = ctrl.NoCommunicationDictionaryID(MelriZaCommonModule.IsGridVisible, ApplicationRuntime.PollingModule.IsCalibrationRunning, AppContext.AppContext.CommunicationStatus(0), MelriZaCommonModule.FormStates(FormIndex).Base.Parola_Ok)
         ' A reason of 0 adds no text. A reason above 0 indexes ErrorReasonTexts and is appended
         ' after a blank line, for example "Pump" + blank line + reason text.
         If reason > 0 Then text = text & Environment.NewLine & Environment.NewLine & AppContext.AppContext.ErrorReasonTexts(reason)
@@ -406,11 +406,11 @@ Partial Friend Class DisplayController
         End Get
         Set(ByVal value As Boolean)
             _hasPendingRedraw = value
-            MelriZaCommonModule.FormStates(WindowIndex).StatoDatiModificati = value
+            MelriZaCommonModule.FormStates(FormIndex).StatoDatiModificati = value
             ' StatoDatiModificati is updated even while frozen. The "* " title marker changes only
             ' when not frozen and only on a transition, so a change made while frozen shows up in
             ' the title only after the next transition.
-            If Not MelriZaCommonModule.FormStates(WindowIndex).Frozen Then
+            If Not MelriZaCommonModule.FormStates(FormIndex).Frozen Then
                 If value Then
                     If _dirtyMarker = "" Then
                         _dirtyMarker = "* "

@@ -19,7 +19,6 @@ Namespace VEAXKUri1SumupvQThgK
 Partial Friend Class DisplayController
 
 
-    Public MyFormIndex As Short
     Public ContentPanel As MelriZa.ScreenContent
     Public ChildForm As Object
     Public ChartPane As StripChart.StripChartModule.StripChartController
@@ -37,13 +36,13 @@ Partial Friend Class DisplayController
     Public Sub UpdateBackColor()
         Dim oldScaleWasEnabled As Boolean
         Dim CtrlWindClass As TalvaLor.CtrlWinClass
-        If LogService.DebugMode And FormStates(MyFormIndex).LogEnable Then
+        If LogService.DebugMode And FormStates(FormIndex).LogEnable Then
             oldScaleWasEnabled = False
-            Select Case FormStates(MyFormIndex).Sottomodalita_comunicazione
+            Select Case FormStates(FormIndex).Sottomodalita_comunicazione
                 Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE
                     ' controllo se ci sono oggetti area ed oggetti potsel nella finestra
-                    If FormStates(MyFormIndex).QuantitaOggettiFinestra > 0 Then
-                        For Each CtrlWindClass In ControlCache(MyFormIndex).Values
+                    If FormStates(FormIndex).QuantitaOggettiFinestra > 0 Then
+                        For Each CtrlWindClass In ControlCache(FormIndex).Values
                             Select Case CtrlWindClass.tipo
                                 Case 104, 105
                                     oldScaleWasEnabled = True
@@ -237,14 +236,14 @@ Partial Friend Class DisplayController
 
     Private Sub OnLoadRequested(ByVal sender As Object, ByVal e As System.EventArgs)
         ' solo per forzare l'evento Enter e aggiornare tutti i campi
-        CalibrationTools.ActivateWindowByIndex(MyFormIndex)
+        CalibrationTools.ActivateWindowByIndex(FormIndex)
 
     End Sub
 
     Public Sub LayoutSelectionBox()
-        If CalibrationTools.IsLocked And FormStates(MyFormIndex).Sottomodalita_comunicazione <> MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+        If CalibrationTools.IsLocked And FormStates(FormIndex).Sottomodalita_comunicazione <> MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
             ' Edit mode is forced on before the hook area is shown.
-            If Not FormStates(MyFormIndex).Modifica_Abilitata Then
+            If Not FormStates(FormIndex).Modifica_Abilitata Then
                 ToggleEditMode()
             End If
 
@@ -335,7 +334,7 @@ Partial Friend Class DisplayController
     Public Sub UpdateCaption(ByVal extra_value As String)
         ' setta il caption  
         If CalneZa.CommonModuleAC.CheckDev() Then
-            extra_value &= " I:" & Str(MyFormIndex)
+            extra_value &= " I:" & Str(FormIndex)
         End If
         If ChildForm IsNot Nothing Then
             If Not ActiveWindowProvider.IsMetroStyle Then
@@ -372,7 +371,7 @@ Partial Friend Class DisplayController
     End Function
 
     Public Sub OnFormActivated(ByVal sender As Object, ByVal e As System.EventArgs)
-        CalibrationTools.ActivateWindowByIndex(MyFormIndex)
+        CalibrationTools.ActivateWindowByIndex(FormIndex)
 
     End Sub
 
@@ -402,8 +401,8 @@ Partial Friend Class DisplayController
 
         ' Taken before DisableOtherEditors and DeselectAll change anything, so the logging can be
         ' restored later.
-        Exit_Old_State_OnOff = FormStates(MyFormIndex).LogEnable
-        flaggedOldState = ItemControllers(MyFormIndex).IsFlagged
+        Exit_Old_State_OnOff = FormStates(FormIndex).LogEnable
+        flaggedOldState = ItemControllers(FormIndex).IsFlagged
         DisableOtherEditors(Nothing, Nothing, True)
 
         DeselectAll()
@@ -426,8 +425,8 @@ Partial Friend Class DisplayController
 
             ClearWindow(False)  ' vedi sopra: permette al timer qscan della main windows di processare l'evento.
             ' gestione grafici
-            FormStates(MyFormIndex).Current_X_Position = 0
-            FormStates(MyFormIndex).Current_Y_Position = 0
+            FormStates(FormIndex).Current_X_Position = 0
+            FormStates(FormIndex).Current_Y_Position = 0
             CalibrationTools.ResetUpdateState()
 
             ' The panel lets go of the image before the image is disposed, so a later repaint
@@ -440,16 +439,16 @@ Partial Friend Class DisplayController
             Modified(False)
 
 
-            FormStates(MyFormIndex).ultimo_dtb_aperto = ""
+            FormStates(FormIndex).ultimo_dtb_aperto = ""
             Dim bool = False
 
-            FormStates(MyFormIndex).azzera()
-            FormStates(MyFormIndex).Loaded = False
+            FormStates(FormIndex).azzera()
+            FormStates(FormIndex).Loaded = False
 
 
-            FormStates(MyFormIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_INDEFINITA
+            FormStates(FormIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_INDEFINITA
 
-            FormStates(MyFormIndex).Loaded = False
+            FormStates(FormIndex).Loaded = False
             'resetto l'immagine di backmgrond salvata in formmassimizzata
             CalibrationTools.ApplyLogoAndRefresh(bool)
             CalibrationTools.RefreshUpdatableState()
@@ -475,7 +474,7 @@ Partial Friend Class DisplayController
         ' No mode toggle while writers are enabled.
         If HasEnabledWriters() Then Exit Sub
 
-        With FormStates(MyFormIndex)
+        With FormStates(FormIndex)
 
             Select Case .Sottomodalita_comunicazione
                 Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY, _
@@ -487,14 +486,14 @@ Partial Friend Class DisplayController
     End Sub
     Public Sub OnStripChartPaint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
 
-        Select Case FormStates(MyFormIndex).Sottomodalita_comunicazione
+        Select Case FormStates(FormIndex).Sottomodalita_comunicazione
             Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
                 ' Acts only in strip-chart mode. Any other mode ignores the paint.
                 ChartPane.EmptyHook()
         End Select
     End Sub
     Public Sub OnAreaMouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
-        CalibrationTools.ActivateWindowByIndex(MyFormIndex)
+        CalibrationTools.ActivateWindowByIndex(FormIndex)
 
         If HasEnabledWriters() Then
             ' stoppa l'aggirnamento del focus mentre si sta effettuando un cambio Dbt
@@ -504,7 +503,7 @@ Partial Friend Class DisplayController
 
             ' When the tools are locked outside calibration, a left click sends the point to the
             ' window editor and no area selection starts.
-            If CalibrationTools.IsLocked And Not (FormStates(MyFormIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE) Then
+            If CalibrationTools.IsLocked And Not (FormStates(FormIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE) Then
                 ' pipe per invio dati strumento per reg posizioni in window editor
                 ShowPopupAt(AppContext.AppContext.EditorForm, e.X, e.Y)
                 Exit Sub
@@ -513,13 +512,13 @@ Partial Friend Class DisplayController
             If Not CalibrationTools.IsRunning Then
                 IsLocked = True
 
-                FormStates(MyFormIndex).X_Punto1_areasel = e.X
-                FormStates(MyFormIndex).Y_Punto1_areasel = e.Y
+                FormStates(FormIndex).X_Punto1_areasel = e.X
+                FormStates(FormIndex).Y_Punto1_areasel = e.Y
 
                 ' Both corners start at the click point, so the area has zero size until the mouse
                 ' moves.
-                FormStates(MyFormIndex).X_Punto2_areasel = e.X
-                FormStates(MyFormIndex).Y_Punto2_areasel = e.Y
+                FormStates(FormIndex).X_Punto2_areasel = e.X
+                FormStates(FormIndex).Y_Punto2_areasel = e.Y
             Else
                 Exit Sub
             End If
@@ -535,8 +534,8 @@ Partial Friend Class DisplayController
             ' The context menu is refused during a drag, while locked or running, or when the
             ' window cannot be activated. It opens only in display or calibration mode.
             If Not (IsLocked Or CalibrationTools.IsLocked Or CalibrationTools.IsRunning) Then
-                If Not CalibrationTools.ActivateWindowByIndex(MyFormIndex) Then Exit Sub
-                Select Case FormStates(MyFormIndex).Sottomodalita_comunicazione
+                If Not CalibrationTools.ActivateWindowByIndex(FormIndex) Then Exit Sub
+                Select Case FormStates(FormIndex).Sottomodalita_comunicazione
                     Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY, _
                          MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE
                         _dragStartX = e.X
@@ -550,11 +549,11 @@ Partial Friend Class DisplayController
 
     End Sub
     Public Sub OnAreaMouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
-        CalibrationTools.ActivateWindowByIndex(MyFormIndex)
+        CalibrationTools.ActivateWindowByIndex(FormIndex)
         ' a partire da questo punto 2 calcola tutte le areee che vengono intercettate e le gestisce
         If IsLocked Then
             IsLocked = False
-            With FormStates(MyFormIndex)
+            With FormStates(FormIndex)
                 .X_Punto2_areasel = e.X
                 .Y_Punto2_areasel = e.Y
 
@@ -575,7 +574,7 @@ Partial Friend Class DisplayController
     Public Sub OnAreaMouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         If IsLocked Then
             ' sto definendo l'area ad occhio senon facio niente
-            With FormStates(MyFormIndex)
+            With FormStates(FormIndex)
                 .X_Punto2_areasel = e.X
                 .Y_Punto2_areasel = e.Y
                 FrontPictureBox.SendToBack()
@@ -588,7 +587,7 @@ Partial Friend Class DisplayController
 
             End With
         Else
-            If CalibrationTools.IsLocked And Not (FormStates(MyFormIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE) Then
+            If CalibrationTools.IsLocked And Not (FormStates(FormIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE) Then
                 MoveMarker(e.X, e.Y)
                 AppContext.AppContext.SetStatusText(MenuItemResolver.ResolveMenuItem("StatusBar_frmWinEditor", "DESTPOINT") & " " & CalibrationTools.SnapToNearestEightMultiple(e.X + 0).ToString & ", " & CalibrationTools.SnapToNearestEightValue(e.Y + 0).ToString())
             End If

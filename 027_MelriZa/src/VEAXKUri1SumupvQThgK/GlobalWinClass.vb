@@ -18,7 +18,7 @@ Partial Friend Class DisplayController
 
         ' When several controls match, the last one wins. If none match, the ByRef outputs are
         ' left as the caller passed them.
-        For Each ctrl In MelriZaCommonModule.ControlCache(Me.WindowIndex).Values
+        For Each ctrl In MelriZaCommonModule.ControlCache(Me.FormIndex).Values
             If ctrl.CtrlAggiornabile Then
                 If Trim(ctrl.DbMisCompleto_get()) <> "" Then
                     If System.IO.Path.GetFileNameWithoutExtension(ctrl.DbMisCompleto_get()) <> "" Then

@@ -10,7 +10,6 @@ Imports FormHandling
 Namespace VEAXKUri1SumupvQThgK
 Partial Friend Class DisplayController
 
-    Public CurrentWindowIndex As Short
 
     Public Function PasteSelectedControls(ByVal incrX As Integer, ByVal incrY As Integer, ByRef CollectionCtrlToSel() As String) As Boolean
         Dim OKCriterio1 As Boolean
@@ -34,16 +33,16 @@ Partial Friend Class DisplayController
                 OKCriterio1 = Me.AreLineSettingsCompatible(CtrlCopiato)
                 If OKCriterio1 Then
                     Dim ctrlincollato As CtrlWinClass = DirectCast(CtrlCopiato.Clone, CtrlWinClass)
-                    ctrlincollato.windowindex = Me.CurrentWindowIndex
+                    ctrlincollato.windowindex = Me.FormIndex
                     ctrlincollato.Selected = False
                     ' The copy keeps its offset inside the selection and is shifted by whole grid
                     ' steps. For example, dx_vertice_selezione 40, incrX 3 and GridStepX 8 give
                     ' posx 64.
                     ctrlincollato.posx = ctrlincollato.dx_vertice_selezione + incrX * AppContext.AppContext.GridStep
                     ctrlincollato.posy = ctrlincollato.dy_vertice_selezione + incrY * AppContext.AppContext.GridStep
-                    ctrlincollato.ID = CalibrationTools.NextControlId(CurrentWindowIndex)
+                    ctrlincollato.ID = CalibrationTools.NextControlId(FormIndex)
                     ctrlincollato.OrdineScritturaPerLogStoreEChart = ctrlincollato.ID
-                    ctrlincollato.MyKeyInCollection = CalibrationTools.BuildTimestampedId(CurrentWindowIndex, ctrlincollato.ID)
+                    ctrlincollato.MyKeyInCollection = CalibrationTools.BuildTimestampedId(FormIndex, ctrlincollato.ID)
                     indice += 1
                     ' The first paste replaces the caller's array with a one-element array, and
                     ' each later paste grows it by one. If nothing is pasted, the array is
@@ -58,7 +57,7 @@ Partial Friend Class DisplayController
                     ctrlincollato.CtrlAggiornabile = True
                     ' Dictionary.Add throws if NextControlId returns an ID already present in this
                     ' window.
-                    MelriZaCommonModule.ControlCache(Me.CurrentWindowIndex).Add(ctrlincollato.ID, ctrlincollato)
+                    MelriZaCommonModule.ControlCache(Me.FormIndex).Add(ctrlincollato.ID, ctrlincollato)
                     Me.BuildControl(ctrlincollato)
                     Dim CreatoDeviceDriver As Boolean = False
                     If (ctrlincollato.CtrlAggiornabile) Then
@@ -94,9 +93,9 @@ Partial Friend Class DisplayController
         Next
         ' Page-wide refreshes run only when at least one control was pasted.
         If PasteSelectedControls Then
-            Me.MarkAllControlsUpdated(CurrentWindowIndex)
-            CalibrationTools.UpdateCommunicationEnabled(CurrentWindowIndex)
-            CalibrationTools.RefreshWindowControls(CurrentWindowIndex)
+            Me.MarkAllControlsUpdated(FormIndex)
+            CalibrationTools.UpdateCommunicationEnabled(FormIndex)
+            CalibrationTools.RefreshWindowControls(FormIndex)
             Me.AlignWindowControls()
             If FormController.ActiveControl IsNot Nothing Then
                 ResetDevices(FormController.ActiveControl.DbMisBasePuro_get(), False)
@@ -132,7 +131,7 @@ Partial Friend Class DisplayController
         ' only in RtuList(0).
         If CtrlCursor.DbMisBasePuro_get() <> "" And Not (CtrlCursor.tipo = 1) And DevProtocollo <> "" And DevProtocollo <> "ETHERNET" And DevBitRate <> 0 Then
 
-            For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.CurrentWindowIndex).Values
+            For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.FormIndex).Values
 
                 If CtrlCopiato.CtrlAggiornabile Then
                     If CtrlCopiato.DbMisBasePuro_get() <> "" Then
@@ -179,7 +178,7 @@ Partial Friend Class DisplayController
         End If
         Dim visibile As Boolean
 
-        For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.CurrentWindowIndex).Values
+        For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.FormIndex).Values
             If CtrlCopiato.CtrlAggiornabile Then
                 If CtrlCopiato.Selected Then
                     ' Undo is pushed for every selected updatable control. Redo is pushed below
@@ -200,7 +199,7 @@ Partial Friend Class DisplayController
                 End If
             End If
         Next
-        CalibrationTools.UpdateCommunicationEnabled(CurrentWindowIndex)
+        CalibrationTools.UpdateCommunicationEnabled(FormIndex)
         KnobController.HandleKnobLinkState()
         UpdateStatusItems()
         Modified(True)
@@ -218,7 +217,7 @@ Partial Friend Class DisplayController
             Exit Sub
         End If
         Dim visibile As Boolean
-        For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.CurrentWindowIndex).Values
+        For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.FormIndex).Values
             If CtrlCopiato.CtrlAggiornabile Then
                 If CtrlCopiato.Selected Then
                     Me.PushUndoState(CtrlCopiato)
@@ -235,7 +234,7 @@ Partial Friend Class DisplayController
                 End If
             End If
         Next
-        CalibrationTools.UpdateCommunicationEnabled(CurrentWindowIndex)
+        CalibrationTools.UpdateCommunicationEnabled(FormIndex)
         KnobController.HandleKnobLinkState()
         UpdateStatusItems()
         Modified(True)
@@ -272,7 +271,7 @@ Partial Friend Class DisplayController
                     ' Every selected tipo 5 control takes the cursor's size, whether that size is
                     ' larger or smaller.
                     maxLedOrGaugeOrCustomControlSize = CtrlCursor.LedOrGaugeOrCustomControlSize
-                    For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.CurrentWindowIndex).Values
+                    For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.FormIndex).Values
                         If CtrlCopiato.Selected Then
                             Select Case CtrlCopiato.tipo
                                 Case 5
@@ -293,7 +292,7 @@ Partial Friend Class DisplayController
                     Next
                 Case 4
                     maxLedOrGaugeOrCustomControlSize = CtrlCursor.LedOrGaugeOrCustomControlSize
-                    For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.CurrentWindowIndex).Values
+                    For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.FormIndex).Values
                         If CtrlCopiato.Selected Then
                             Select Case CtrlCopiato.tipo
                                 Case 4
@@ -318,7 +317,7 @@ Partial Friend Class DisplayController
                     maxlargh1_valenza = CtrlCursor.LarghezzaTesto1
                     maxlargh2_valenza = CtrlCursor.LarghezzaTesto2
                     maxlargh3_valenza = CtrlCursor.LarghezzaTestoV
-                    For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.CurrentWindowIndex).Values
+                    For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.FormIndex).Values
                         If CtrlCopiato.Selected Then
                             Select Case CtrlCopiato.tipo
                                 ' Tipo 13 counts toward the maxima, but the loop below never
@@ -336,7 +335,7 @@ Partial Friend Class DisplayController
                             End Select
                         End If
                     Next
-                    For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.CurrentWindowIndex).Values
+                    For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.FormIndex).Values
                         If CtrlCopiato.Selected Then
                             Select Case CtrlCopiato.tipo
                                 Case 2, 11
@@ -367,8 +366,8 @@ Partial Friend Class DisplayController
             End Select
         End If
         ' This runs whether or not anything was resized.
-        MelriZaCommonModule.FormStates(Me.CurrentWindowIndex).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
-        CalibrationTools.UpdateCommunicationEnabled(CurrentWindowIndex)
+        MelriZaCommonModule.FormStates(Me.FormIndex).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
+        CalibrationTools.UpdateCommunicationEnabled(FormIndex)
         KnobController.HandleKnobLinkState()
         UpdateStatusItems()
         Modified(True)
@@ -395,7 +394,7 @@ Partial Friend Class DisplayController
         Dim XMax As Integer = Integer.MinValue
         Dim YMax As Integer = Integer.MinValue
         Dim swcx, swcy As Integer
-        For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.CurrentWindowIndex).Values
+        For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.FormIndex).Values
             If CtrlCopiato.Selected Then
                 Dim SwcCopy As New System.Windows.Forms.Control
                 Me.TryGetControl(CtrlCopiato.MyKeyInCollection, visibile, SwcCopy)
@@ -421,7 +420,7 @@ Partial Friend Class DisplayController
     ''' This is a linear scan of the current window only. The key is compared with the exact string.
     ''' </summary>
     Public Function HasControlWithKey(ByVal MyKeyInCollection As String) As Boolean
-        For Each ctrlxx As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.CurrentWindowIndex).Values
+        For Each ctrlxx As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.FormIndex).Values
             If ctrlxx.MyKeyInCollection = MyKeyInCollection Then
                 Return True
             End If
@@ -433,8 +432,8 @@ Partial Friend Class DisplayController
         ' Unlike the other members, this one tolerates a window with no entry in ControlCache. The
         ' other members index it directly, which throws KeyNotFoundException if the entry is
         ' missing.
-        If MelriZaCommonModule.ControlCache.ContainsKey(Me.CurrentWindowIndex) Then
-            For Each ctrl_selezionato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.CurrentWindowIndex).Values
+        If MelriZaCommonModule.ControlCache.ContainsKey(Me.FormIndex) Then
+            For Each ctrl_selezionato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.FormIndex).Values
                 ' Only the current window is cleared. Selections in other windows stay, and
                 ' PasteSelectedControls reads them.
                 ctrl_selezionato.Selected = False

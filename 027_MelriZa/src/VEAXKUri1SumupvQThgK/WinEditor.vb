@@ -23,7 +23,6 @@ Namespace VEAXKUri1SumupvQThgK
         Private _fallbackWidth As Integer 'Width
         Private _fallbackHeight As Integer 'Height
 
-        Public WindowIndex As Short
 #End Region
 
 #Region "EVENTI"
@@ -42,7 +41,7 @@ Namespace VEAXKUri1SumupvQThgK
             _lastKeyTick = t
             If t < t1 Then Exit Sub
 
-            If MelriZaCommonModule.FormStates(WindowIndex).Modifica_Abilitata Then
+            If MelriZaCommonModule.FormStates(FormIndex).Modifica_Abilitata Then
                 ' Ctrl+Z/Y/C run only while editing is enabled. The key still continues into the
                 ' Select below, where it reaches Case Else.
                 If e.KeyCode = Keys.Z AndAlso e.Control Then ReloadAndFocus()
@@ -62,11 +61,11 @@ Namespace VEAXKUri1SumupvQThgK
                     ElseIf HasEnabledWriters() Then
                         DisableOtherEditors(Nothing, Nothing, False)
                     Else
-                        CalibrationData.ActiveWindowProvider.RequestedWindowIndex = WindowIndex
+                        CalibrationData.ActiveWindowProvider.RequestedWindowIndex = FormIndex
                     End If
 
                 Case Keys.Delete
-                    If MelriZaCommonModule.FormStates(WindowIndex).Modifica_Abilitata Then
+                    If MelriZaCommonModule.FormStates(FormIndex).Modifica_Abilitata Then
                         If Not HasEnabledWriters() Then
                             ' Delete requires editing enabled, no open writers, and calibration
                             ' neither locked nor running.
@@ -79,7 +78,7 @@ Namespace VEAXKUri1SumupvQThgK
                 Case Keys.Enter
                     ' Enter acts only when exactly one control is selected.
                     If CountSelected() = 1 Then
-                        For Each ctrl In MelriZaCommonModule.ControlCache(WindowIndex).Values
+                        For Each ctrl In MelriZaCommonModule.ControlCache(FormIndex).Values
                             If ctrl.Selected Then
                                 ToggleCommand(ctrl)
                                 Exit For
@@ -92,7 +91,7 @@ Namespace VEAXKUri1SumupvQThgK
                         ' Digit keys 1–9 work from both the main row and the numpad. Every enabled
                         ' control whose shortcut index matches is toggled, because the loop does
                         ' not stop at the first match. Indexes outside 1–9 never fire.
-                        For Each ctrl In MelriZaCommonModule.ControlCache(WindowIndex).Values
+                        For Each ctrl In MelriZaCommonModule.ControlCache(FormIndex).Values
                             If ctrl.CommandEnabled Then
                                 If ctrl.CommandShortCutIndex > 0 Then
                                     Dim ShortCutNum As Integer = CInt(ctrl.CommandShortCutIndex)
@@ -163,17 +162,17 @@ Namespace VEAXKUri1SumupvQThgK
         Private Sub ChildForm_KeyTab()
             C.CommonModuleAC.SuperDebugPrint("ChildForm_KeyTab")
             ' Tab does nothing until the form has fully loaded, and Ctrl+Tab is ignored.
-            If Not MelriZaCommonModule.FormStates(WindowIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE Then Exit Sub
+            If Not MelriZaCommonModule.FormStates(FormIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE Then Exit Sub
             If My.Computer.Keyboard.CtrlKeyDown Then Exit Sub
             ' Renumbering comes first so the write orders read below are current.
-            App.DeviceStatus.CalibrationTools.RenumberControlsOrder(WindowIndex)
+            App.DeviceStatus.CalibrationTools.RenumberControlsOrder(FormIndex)
 
             Dim xCount As Integer = 0
             Dim CtrlSelezionato As B.CtrlWinClass = Nothing
             Dim OrdineScritturaDiControlloSelezionato As Integer
             ' CtrlSelezionato ends as the last selected control found. Stepping only runs when
             ' exactly one is selected.
-            For Each Ctrl In MelriZaCommonModule.ControlCache(WindowIndex).Values
+            For Each Ctrl In MelriZaCommonModule.ControlCache(FormIndex).Values
                 If Ctrl.Selected Then
                     CtrlSelezionato = Ctrl
                     xCount = xCount + 1
@@ -194,9 +193,9 @@ Namespace VEAXKUri1SumupvQThgK
                     ' order, so the SortedDictionary yields them in ascending write order. Add
                     ' throws on a repeated write order, and nothing here catches it, so write
                     ' orders must be unique among these controls.
-                    For Each StrumentiLogAbilitatiALog As Integer In MelriZaCommonModule.ControlCache(WindowIndex).Keys
+                    For Each StrumentiLogAbilitatiALog As Integer In MelriZaCommonModule.ControlCache(FormIndex).Keys
                         Dim CtrlWinClass_TEMP As New B.CtrlWinClass
-                        MelriZaCommonModule.ControlCache(WindowIndex).TryGetValue(StrumentiLogAbilitatiALog, CtrlWinClass_TEMP)
+                        MelriZaCommonModule.ControlCache(FormIndex).TryGetValue(StrumentiLogAbilitatiALog, CtrlWinClass_TEMP)
                         If CtrlWinClass_TEMP.CtrlAggiornabile Then
                             If CtrlWinClass_TEMP.tipo = 6 Then
                                 Call ListaCtrlAbilitatiALogStore.Add(CtrlWinClass_TEMP.OrdineScritturaPerLogStoreEChart, StrumentiLogAbilitatiALog)
@@ -218,7 +217,7 @@ Namespace VEAXKUri1SumupvQThgK
                                 Try
                                     Dim chiave As Integer
                                     ListaCtrlAbilitatiALogStore.TryGetValue(index, chiave)
-                                    MelriZaCommonModule.ControlCache(WindowIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
+                                    MelriZaCommonModule.ControlCache(FormIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
                                 Catch ex As Exception
                                     C.CommonModuleAC.SuperDebugPrint(ex.Message)
                                     CtrlSelezionatoDaAbilitare = Nothing
@@ -235,7 +234,7 @@ Namespace VEAXKUri1SumupvQThgK
                                     Try
                                         Dim chiave As Integer
                                         ListaCtrlAbilitatiALogStore.TryGetValue(index, chiave)
-                                        MelriZaCommonModule.ControlCache(WindowIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
+                                        MelriZaCommonModule.ControlCache(FormIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
                                     Catch ex As Exception
                                         C.CommonModuleAC.SuperDebugPrint(ex.Message)
                                         CtrlSelezionatoDaAbilitare = Nothing
@@ -256,7 +255,7 @@ Namespace VEAXKUri1SumupvQThgK
                                 Try
                                     Dim chiave As Integer
                                     ListaCtrlAbilitatiALogStore.TryGetValue(index, chiave)
-                                    MelriZaCommonModule.ControlCache(WindowIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
+                                    MelriZaCommonModule.ControlCache(FormIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
                                 Catch ex As Exception
                                     C.CommonModuleAC.SuperDebugPrint(ex.Message)
                                     CtrlSelezionatoDaAbilitare = Nothing
@@ -274,7 +273,7 @@ Namespace VEAXKUri1SumupvQThgK
                                     Try
                                         Dim chiave As Integer
                                         ListaCtrlAbilitatiALogStore.TryGetValue(index, chiave)
-                                        MelriZaCommonModule.ControlCache(WindowIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
+                                        MelriZaCommonModule.ControlCache(FormIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
                                     Catch ex As Exception
                                         C.CommonModuleAC.SuperDebugPrint(ex.Message)
                                         CtrlSelezionatoDaAbilitare = Nothing
@@ -288,7 +287,7 @@ Namespace VEAXKUri1SumupvQThgK
                     ' fails, the new selection stays and the error is only logged. PendingItems is
                     ' cleared before RefreshSelection so the refresh does not see the previous
                     ' selection.
-                    If CtrlSelezionatoDaAbilitare IsNot Nothing AndAlso CtrlSelezionatoDaAbilitare.windowindex = WindowIndex AndAlso CtrlSelezionatoDaAbilitare.tipo = 6 Then
+                    If CtrlSelezionatoDaAbilitare IsNot Nothing AndAlso CtrlSelezionatoDaAbilitare.windowindex = FormIndex AndAlso CtrlSelezionatoDaAbilitare.tipo = 6 Then
                         CtrlSelezionato.Selected = False
                         CtrlSelezionatoDaAbilitare.Selected = True
                         PendingItems.Clear()
@@ -317,8 +316,8 @@ Namespace VEAXKUri1SumupvQThgK
             If App.DeviceStatus.CalibrationTools.IsLocked = True Then
                 ' Nothing happens if this form is already in calibration communication submode.
                 ' Otherwise, while calibration is locked, this window is activated.
-                If MelriZaCommonModule.FormStates(WindowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then Exit Sub
-                App.DeviceStatus.CalibrationTools.ActivateWindowByIndex(WindowIndex)
+                If MelriZaCommonModule.FormStates(FormIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then Exit Sub
+                App.DeviceStatus.CalibrationTools.ActivateWindowByIndex(FormIndex)
             End If
         End Sub
 
@@ -346,7 +345,7 @@ Namespace VEAXKUri1SumupvQThgK
         End Sub
 
         Public Sub LogChildFormBounds()
-            If Not MelriZaCommonModule.FormStates(WindowIndex).RealChild Then
+            If Not MelriZaCommonModule.FormStates(FormIndex).RealChild Then
                 AppContext.AppContext.DisplayWindowsCoord()
             Else
                 ' Logs corners and size. Left 10, Top 20, Width 300, Height 200 gives x1 10, y1
@@ -385,11 +384,11 @@ Namespace VEAXKUri1SumupvQThgK
 
             ' If the child position and the panel size are unchanged, this exits early, and the
             ' export workspace is not rebuilt.
-            If _cachedLeft = MelriZaCommonModule.ItemControllers(WindowIndex).GetChildLeft() And _cachedTop = MelriZaCommonModule.ItemControllers(WindowIndex).GetChildTop() And _cachedWidth = ContentPanel.Width And _cachedHeight = ContentPanel.Height Then
+            If _cachedLeft = MelriZaCommonModule.ItemControllers(FormIndex).GetChildLeft() And _cachedTop = MelriZaCommonModule.ItemControllers(FormIndex).GetChildTop() And _cachedWidth = ContentPanel.Width And _cachedHeight = ContentPanel.Height Then
                 Exit Sub
             End If
-            _cachedLeft = MelriZaCommonModule.ItemControllers(WindowIndex).GetChildLeft()
-            _cachedTop = MelriZaCommonModule.ItemControllers(WindowIndex).GetChildTop()
+            _cachedLeft = MelriZaCommonModule.ItemControllers(FormIndex).GetChildLeft()
+            _cachedTop = MelriZaCommonModule.ItemControllers(FormIndex).GetChildTop()
 
             ' Position-only changes skip the layout refresh. A size change refreshes only a
             ' visible host: the native child, the metro child, or the fallback screen when there

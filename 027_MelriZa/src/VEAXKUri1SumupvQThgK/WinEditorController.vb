@@ -21,7 +21,7 @@ Partial Friend Class DisplayController
         numetichettelette = 0
         ElapsedTime = My.Computer.Clock.TickCount
 
-        For Each ctrl As CtrlWinClass In MelriZaCommonModule.ControlCache(MFC_WINDOW_OBJECT_KEY).Values
+        For Each ctrl As CtrlWinClass In MelriZaCommonModule.ControlCache(FormIndex).Values
             If ctrl.CtrlAggiornabile Then
                 If ctrl.tipo <> 1 Then
                     ' Tipo 1 controls, and controls without a base variable name, are never read.
@@ -51,7 +51,7 @@ Partial Friend Class DisplayController
                                 If IsOk Then
                                     ' The counters change only through this call. If no call
                                     ' raises TotalVarNum, the function returns 2.
-                                    Call ApplicationRuntime.PollingModule.ResolveChannelAddresses(MFC_WINDOW_OBJECT_KEY, ctrl, TotalVarNum, numetichettelette)
+                                    Call ApplicationRuntime.PollingModule.ResolveChannelAddresses(FormIndex, ctrl, TotalVarNum, numetichettelette)
                                 End If
                             End If
                         End If
@@ -72,9 +72,9 @@ Partial Friend Class DisplayController
     End Function
 
     Public Function AllControlsValid(ByVal subset As String) As Boolean
-        If MelriZaCommonModule.ControlCache.ContainsKey(MFC_WINDOW_OBJECT_KEY) Then
-            If MelriZaCommonModule.ControlCache(MFC_WINDOW_OBJECT_KEY) IsNot Nothing Then
-                For Each ctrl As CtrlWinClass In MelriZaCommonModule.ControlCache(MFC_WINDOW_OBJECT_KEY).Values
+        If MelriZaCommonModule.ControlCache.ContainsKey(FormIndex) Then
+            If MelriZaCommonModule.ControlCache(FormIndex) IsNot Nothing Then
+                For Each ctrl As CtrlWinClass In MelriZaCommonModule.ControlCache(FormIndex).Values
                     ' Unlike ReadControls, the subset comparison here is case-sensitive and uses
                     ' the control's variable name.
                     If subset = "" Or subset = ctrl.DbMisBasePuro_get() Then
@@ -106,7 +106,7 @@ Partial Friend Class DisplayController
                         Dim opres As Integer = ReadControls(current, onlyE)
                         Select Case opres
                             Case 1, 2
-                                KnobController.UpdateKnobsInWindow(MFC_WINDOW_OBJECT_KEY)
+                                KnobController.UpdateKnobsInWindow(FormIndex)
                                 If Not PendingItems Is Nothing Then PendingItems.Clear()
                                 RefreshSelection(3, False)
                         End Select
@@ -167,7 +167,7 @@ Partial Friend Class DisplayController
         LineConfigs(i).IsVisible = True
 
         ' CShort throws an overflow error above 32767 entries.
-        MelriZaCommonModule.FormStates(MFC_WINDOW_OBJECT_KEY).CommIDListCount = CShort(i)
+        MelriZaCommonModule.FormStates(FormIndex).CommIDListCount = CShort(i)
 
         Return i
     End Function
@@ -280,7 +280,7 @@ Partial Friend Class DisplayController
         Dim ConnectionRateLbl As New ToolStripDropDownButton
 
         ConnectionRateLbl.Name = "SMOOTHINGLEVEL"
-        ConnectionRateLbl.Text = Trim(AppContext.AppContext.LoadPhrase("StatusBar_frmWinEditor", "SMOOTHINGLEVEL", Nothing)) & ": " & MelriZaCommonModule.FormStates(MFC_WINDOW_OBJECT_KEY).SmoothingLevel.ToString
+        ConnectionRateLbl.Text = Trim(AppContext.AppContext.LoadPhrase("StatusBar_frmWinEditor", "SMOOTHINGLEVEL", Nothing)) & ": " & MelriZaCommonModule.FormStates(FormIndex).SmoothingLevel.ToString
 
         For i = 0 To 10
             ' Item text must stay a plain integer, because the click handler converts the text
@@ -302,27 +302,27 @@ Partial Friend Class DisplayController
 
     Private Sub smoothinglevel_sb_Click(sender As Object, e As EventArgs)
         Dim sLevel As String = CType(sender, ToolStripItem).Text
-        CalibrationTools.SetSmoothingLevel(MFC_WINDOW_OBJECT_KEY, CType(sLevel, Integer))
+        CalibrationTools.SetSmoothingLevel(FormIndex, CType(sLevel, Integer))
         ' The label shows the level stored in FormStates after SetSmoothingLevel, not the clicked
         ' text.
-        CType(ContentPanel.Controls("info"), StatusStrip).Items.Item("SMOOTHINGLEVEL").Text = Trim(AppContext.AppContext.LoadPhrase("StatusBar_frmWinEditor", "SMOOTHINGLEVEL", Nothing)) & ": " & MelriZaCommonModule.FormStates(MFC_WINDOW_OBJECT_KEY).SmoothingLevel.ToString
+        CType(ContentPanel.Controls("info"), StatusStrip).Items.Item("SMOOTHINGLEVEL").Text = Trim(AppContext.AppContext.LoadPhrase("StatusBar_frmWinEditor", "SMOOTHINGLEVEL", Nothing)) & ": " & MelriZaCommonModule.FormStates(FormIndex).SmoothingLevel.ToString
     End Sub
 
 
     Public Sub SetdFgicoBIcon(ByRef iconaclock As Drawing.Image, ByRef pgif As Drawing.Image, ByRef ppag As Drawing.Image)
         Dim issubscadaeditmod As Boolean = False
         Dim klistamodificata As Boolean = False
-        If MelriZaCommonModule.FormStates(MFC_WINDOW_OBJECT_KEY).LogEnable Then
-            If (Not MelriZaCommonModule.ItemControllers(MFC_WINDOW_OBJECT_KEY).IsFlagged) Then
-                Select Case MelriZaCommonModule.FormStates(MFC_WINDOW_OBJECT_KEY).Sottomodalita_comunicazione
+        If MelriZaCommonModule.FormStates(FormIndex).LogEnable Then
+            If (Not MelriZaCommonModule.ItemControllers(FormIndex).IsFlagged) Then
+                Select Case MelriZaCommonModule.FormStates(FormIndex).Sottomodalita_comunicazione
                     Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE
                         ' With no window objects, neither flag is set, so iconaclock and pgif keep
                         ' the caller's values and only ppag is assigned.
-                        If MelriZaCommonModule.FormStates(MFC_WINDOW_OBJECT_KEY).QuantitaOggettiFinestra > 0 Then
+                        If MelriZaCommonModule.FormStates(FormIndex).QuantitaOggettiFinestra > 0 Then
 
                             ' Only the first control in the cache decides, because of the Exit
                             ' For. Types 104 and 105 suppress the clock and frame icons.
-                            For Each tempKey As CtrlWinClass In MelriZaCommonModule.ControlCache(MFC_WINDOW_OBJECT_KEY).Values
+                            For Each tempKey As CtrlWinClass In MelriZaCommonModule.ControlCache(FormIndex).Values
                                 Select Case tempKey.tipo
                                     Case 104, 105
                                         klistamodificata = True
@@ -359,10 +359,10 @@ Partial Friend Class DisplayController
                 End If
                 ppag = My.Resources.page
             Else
-                Select Case MelriZaCommonModule.FormStates(MFC_WINDOW_OBJECT_KEY).Sottomodalita_comunicazione
+                Select Case MelriZaCommonModule.FormStates(FormIndex).Sottomodalita_comunicazione
                     Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE
-                        If MelriZaCommonModule.FormStates(MFC_WINDOW_OBJECT_KEY).QuantitaOggettiFinestra > 0 Then
-                            For Each tempKey As CtrlWinClass In MelriZaCommonModule.ControlCache(MFC_WINDOW_OBJECT_KEY).Values
+                        If MelriZaCommonModule.FormStates(FormIndex).QuantitaOggettiFinestra > 0 Then
+                            For Each tempKey As CtrlWinClass In MelriZaCommonModule.ControlCache(FormIndex).Values
                                 Select Case tempKey.tipo
                                     Case 104, 105
                                         issubscadaeditmod = False
@@ -488,7 +488,7 @@ Partial Friend Class DisplayController
         _loadingPicture = New PictureBox With {.Name = "EvidenziatoreErrore", .TabStop = False, .Visible = False, .BackColor = Color.Red}
         ContentPanel.Controls.Add(_loadingPicture)
 
-        For Each tempKey As CtrlWinClass In MelriZaCommonModule.ControlCache(MFC_WINDOW_OBJECT_KEY).Values
+        For Each tempKey As CtrlWinClass In MelriZaCommonModule.ControlCache(FormIndex).Values
             BuildControl(tempKey)
         Next
 
@@ -500,7 +500,7 @@ Partial Friend Class DisplayController
         ' The label table is reset here too, so entries must be added after this setup.
         ReDim LineConfigs(0)
         FormTools.FormController.HideForm(False)
-        MelriZaCommonModule.FormStates(MFC_WINDOW_OBJECT_KEY).StatoLogEnable_StripChart = False
+        MelriZaCommonModule.FormStates(FormIndex).StatoLogEnable_StripChart = False
     End Sub
 
     Public Sub OnSliderParentEvent(ByVal sender As Object, ByVal e As System.EventArgs)

@@ -23,7 +23,7 @@ Partial Friend Class DisplayController
         Dim cek As Dictionary(Of Integer, CtrlWinClass).ValueCollection.Enumerator
         Dim c As CtrlWinClass
         Try
-            cek = MelriZaCommonModule.ControlCache(editorwin_index).Values.GetEnumerator
+            cek = MelriZaCommonModule.ControlCache(FormIndex).Values.GetEnumerator
             Do While cek.MoveNext
                 c = cek.Current
                 ' A control counts when CtrlAggiornabile is set and it is either selected or a
@@ -50,7 +50,7 @@ Partial Friend Class DisplayController
         Dim cek2 As Dictionary(Of Integer, CtrlWinClass).ValueCollection.Enumerator
         Dim c2 As CtrlWinClass
         Try
-            cek2 = MelriZaCommonModule.ControlCache(editorwin_index).Values.GetEnumerator
+            cek2 = MelriZaCommonModule.ControlCache(FormIndex).Values.GetEnumerator
             Do While cek2.MoveNext
                 c2 = cek2.Current
                 ' Unlike the loop above, this ignores selection, and a DIMMI control does not
@@ -66,7 +66,7 @@ Partial Friend Class DisplayController
 
 
         'VALUTAZIONE STATO INTERRUTTORE ABILITAZIONE MODIFICA
-        If MelriZaCommonModule.FormStates(editorwin_index).Modifica_Abilitata Then
+        If MelriZaCommonModule.FormStates(FormIndex).Modifica_Abilitata Then
             ' The enable loop below writes Enabled again on every item up to the ENABLE entry.
             ' This value survives only if SEND_TO_CHART sits after that entry.
             ContentPanel.ContextMS.Items("WINEDITOR_POPUP_SEND_TO_CHART").Enabled = False
@@ -76,8 +76,8 @@ Partial Friend Class DisplayController
 
         ' The checked marks mirror the stored LogEnable and Modifica_Abilitata values on every
         ' refresh.
-        CType(ContentPanel.ContextMS.Items("WINEDITOR_POPUP_LOGENABLE"), ToolStripMenuItem).Checked = MelriZaCommonModule.FormStates(editorwin_index).LogEnable
-        CType(ContentPanel.ContextMS.Items("WINEDITOR_POPUP_ENABLE"), ToolStripMenuItem).Checked = MelriZaCommonModule.FormStates(editorwin_index).Modifica_Abilitata
+        CType(ContentPanel.ContextMS.Items("WINEDITOR_POPUP_LOGENABLE"), ToolStripMenuItem).Checked = MelriZaCommonModule.FormStates(FormIndex).LogEnable
+        CType(ContentPanel.ContextMS.Items("WINEDITOR_POPUP_ENABLE"), ToolStripMenuItem).Checked = MelriZaCommonModule.FormStates(FormIndex).Modifica_Abilitata
 
         ' Walks the items from the top and sets Enabled from Modifica_Abilitata on each one, up to
         ' and including the item whose Tag is "WINEDITOR_POPUP_ENABLE". Items after it keep their
@@ -86,7 +86,7 @@ Partial Friend Class DisplayController
         ' "-" keep their Enabled value.
         For i As Integer = 0 To ContentPanel.ContextMS.Items.Count - 1
             If ContentPanel.ContextMS.Items(i).Text <> "-" Then
-                ContentPanel.ContextMS.Items(i).Enabled = MelriZaCommonModule.FormStates(editorwin_index).Modifica_Abilitata
+                ContentPanel.ContextMS.Items(i).Enabled = MelriZaCommonModule.FormStates(FormIndex).Modifica_Abilitata
             End If
             If CStr(ContentPanel.ContextMS.Items(i).Tag) = "WINEDITOR_POPUP_ENABLE" Then
                 Exit For
@@ -103,7 +103,7 @@ Partial Friend Class DisplayController
 
         ' Missing flagEnaReplaceAndSetSet or a frozen window disables the edit toggle, sort and
         ' all save entries. No later step in this method enables SORT or the save entries again.
-        If Not AccessControl.EditPermissions.flagEnaReplaceAndSetSet Or MelriZaCommonModule.FormStates(editorwin_index).Frozen = True Then
+        If Not AccessControl.EditPermissions.flagEnaReplaceAndSetSet Or MelriZaCommonModule.FormStates(FormIndex).Frozen = True Then
             ContentPanel.ContextMS.Items("WINEDITOR_POPUP_ENABLE").Enabled = False
             ContentPanel.ContextMS.Items("WINEDITOR_POPUP_SORT").Enabled = False
             ContentPanel.ContextMS.Items("WINEDITOR_POPUP_SAVE").Enabled = False
@@ -115,7 +115,7 @@ Partial Friend Class DisplayController
         ContentPanel.ContextMS.Items("WINEDITOR_POPUP_INFO").Enabled = True
 
         'gestione voce di menu freezed 
-        If MelriZaCommonModule.FormStates(editorwin_index).Frozen = True Then
+        If MelriZaCommonModule.FormStates(FormIndex).Frozen = True Then
             ContentPanel.ContextMS.Items("WINEDITOR_POPUP_PROPERTIES").Enabled = False
             ContentPanel.ContextMS.Items("WINEDITOR_POPUP_PROPERTIES").Text = AppContext.AppContext.LoadPhrase("frmWinEditor", "WINEDITOR_POPUP_PROPERTIES", Nothing)
             ContentPanel.ContextMS.Items("WINEDITOR_POPUP_RGBCOLOR").Visible = False
@@ -123,7 +123,7 @@ Partial Friend Class DisplayController
         End If
 
         ' A sub-mode not listed here leaves every entry as set above.
-        Select Case MelriZaCommonModule.FormStates(editorwin_index).Sottomodalita_comunicazione
+        Select Case MelriZaCommonModule.FormStates(FormIndex).Sottomodalita_comunicazione
             Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
 
 
@@ -244,7 +244,7 @@ Partial Friend Class DisplayController
                 ContentPanel.ContextMS.Items("WINEDITOR_POPUP_SIZERESET").Enabled = False
                 ContentPanel.ContextMS.Items("WINEDITOR_POPUP_MOVE").Enabled = False
                 ContentPanel.ContextMS.Items("WINEDITOR_POPUP_RESET_PROPERTIES").Enabled = False
-                If HasSelection() = True And MelriZaCommonModule.FormStates(editorwin_index).Modifica_Abilitata = True Then
+                If HasSelection() = True And MelriZaCommonModule.FormStates(FormIndex).Modifica_Abilitata = True Then
                     ContentPanel.ContextMS.Items("WINEDITOR_POPUP_ALIGN_SELECTION").Enabled = True
                     ContentPanel.ContextMS.Items("WINEDITOR_POPUP_ALIGNX").Enabled = True
                     ContentPanel.ContextMS.Items("WINEDITOR_POPUP_ALIGNY").Enabled = True
@@ -252,7 +252,7 @@ Partial Friend Class DisplayController
                     ContentPanel.ContextMS.Items("WINEDITOR_POPUP_SIZERESET").Enabled = True
                 End If
                 'radio delle finestre abilitato solo se ci sono controlli compatibili con la funzione di selezione periferiche, in caso di selezionato disabilitato
-                If HasNamedItems() = True And MelriZaCommonModule.FormStates(editorwin_index).Sottomodalita_comunicazione <> DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+                If HasNamedItems() = True And MelriZaCommonModule.FormStates(FormIndex).Sottomodalita_comunicazione <> DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
                     CType(ContentPanel.ContextMS.Items("WINEDITOR_POPUP_SELECT"), ToolStripMenuItem).DropDownItems("WINEDITOR_POPUP_SELECTBYDEVICE").Visible = True
                     ' Called only when the by-device entry is shown, and receives that entry.
                     BuildRecentFilesMenu(CType(CType(ContentPanel.ContextMS.Items("WINEDITOR_POPUP_SELECT"), ToolStripMenuItem).DropDownItems("WINEDITOR_POPUP_SELECTBYDEVICE"), ToolStripMenuItem))
@@ -297,7 +297,7 @@ Partial Friend Class DisplayController
                                 If CurrCtrlFactoryName <> "" Then
 
                                     Try
-                                        CtrlColl = MelriZaCommonModule.ControlCache(editorwin_index).Values.GetEnumerator
+                                        CtrlColl = MelriZaCommonModule.ControlCache(FormIndex).Values.GetEnumerator
                                         'controllo se ho solo ed esclusivamente il controllo corrente come selezionato 
 
                                         Do While CtrlColl.MoveNext
@@ -375,7 +375,7 @@ Partial Friend Class DisplayController
                 ' With Modifica_Abilitata on, the select helpers are enabled. The hidden, external
                 ' and window-resize entries take the Boolean results of UpdateStackedControls and
                 ' UpdateOutsideControls.
-                If MelriZaCommonModule.FormStates(editorwin_index).Modifica_Abilitata = True Then
+                If MelriZaCommonModule.FormStates(FormIndex).Modifica_Abilitata = True Then
                     CType(ContentPanel.ContextMS.Items("WINEDITOR_POPUP_SELECT"), ToolStripMenuItem).DropDownItems("WINEDITOR_POPUP_SELECTALL").Enabled = True
                     CType(ContentPanel.ContextMS.Items("WINEDITOR_POPUP_SELECT"), ToolStripMenuItem).DropDownItems("WINEDITOR_POPUP_SELECTBYDEVICE").Enabled = True
                     CType(ContentPanel.ContextMS.Items("WINEDITOR_POPUP_SELECT"), ToolStripMenuItem).DropDownItems("WINEDITOR_POPUP_SELECTBYFACTORYNAME").Enabled = True
@@ -396,7 +396,7 @@ Partial Friend Class DisplayController
                 End If
 
                 'gestione copy /move puntuale 
-                If HasSelection() = False Or MelriZaCommonModule.FormStates(editorwin_index).Modifica_Abilitata = False Then
+                If HasSelection() = False Or MelriZaCommonModule.FormStates(FormIndex).Modifica_Abilitata = False Then
                     Call UpdateUndoRedoMenu()
 
                     ContentPanel.ContextMS.Items("WINEDITOR_POPUP_COPY").Enabled = False
@@ -405,7 +405,7 @@ Partial Friend Class DisplayController
 
                     ' On this path Properties can be enabled only for a selection in a non-frozen
                     ' window, which here means Modifica_Abilitata is off.
-                    If HasSelection() = True And MelriZaCommonModule.FormStates(editorwin_index).Frozen = False Then
+                    If HasSelection() = True And MelriZaCommonModule.FormStates(FormIndex).Frozen = False Then
                         ' A selection that mixes VARIABLE_AND_TEXT_DISPLAY or
                         ' VARIABLE_NUMERIC_DISPLAY with DIMMI disables Properties. Its label
                         ' becomes the plain Properties word, a space, then the
@@ -494,7 +494,7 @@ Partial Friend Class DisplayController
                 ContentPanel.ContextMS.Items("WINEDITOR_POPUP_RESIZEWINDOW").Visible = False
 
                 'solo nel caso in cui la finestra sia vuota si potrà agire dal contest per creare nuove scale 
-                If MelriZaCommonModule.FormStates(editorwin_index).QuantitaOggettiFinestra = 0 Then
+                If MelriZaCommonModule.FormStates(FormIndex).QuantitaOggettiFinestra = 0 Then
 
                     ContentPanel.ContextMS.Items("WINEDITOR_POPUP_CALIBRATIONCURVE").Visible = CalibrationData.ActiveWindowProvider.CurveEditingEnabled
 
@@ -518,7 +518,7 @@ Partial Friend Class DisplayController
                     ' ControlCache decides which set of entries is applied. If no control has a
                     ' listed type, these entries keep the state left by earlier code or by an
                     ' earlier call.
-                    For Each cc In MelriZaCommonModule.ControlCache(editorwin_index).Values
+                    For Each cc In MelriZaCommonModule.ControlCache(FormIndex).Values
                         Select Case cc.tipo
 
                             Case Ctrl_Type.CALIBRATION_VALUE, Ctrl_Type.CALIBRATION_ARRAY
@@ -531,7 +531,7 @@ Partial Friend Class DisplayController
                                 ' Delete becomes visible only with Modifica_Abilitata on, and is
                                 ' enabled only with a selection. With editing off it is disabled,
                                 ' but its visibility stays as earlier code set it.
-                                If MelriZaCommonModule.FormStates(editorwin_index).Modifica_Abilitata Then
+                                If MelriZaCommonModule.FormStates(FormIndex).Modifica_Abilitata Then
                                     ContentPanel.ContextMS.Items("WINEDITOR_POPUP_CALIBRATIONVALUE").Enabled = True
 
 

@@ -10,7 +10,6 @@ Namespace VEAXKUri1SumupvQThgK
 Partial Friend Class DisplayController
 
 
-	Public SpyNumber As Short
 
 
     ''' <summary>
@@ -31,7 +30,7 @@ Partial Friend Class DisplayController
         green = False
         blue = False
 
-        For Each ctrl1 As CtrlWinClass In ControlCache(SpyNumber).Values
+        For Each ctrl1 As CtrlWinClass In ControlCache(FormIndex).Values
             If ctrl1.Selected Then
                 counter = counter + 1
                 If ctrl1.tipo = 2 Then
@@ -78,7 +77,7 @@ Partial Friend Class DisplayController
     ''' tipo are left untouched, and a channel control that is not selected keeps its value.
     ''' </summary>
     Public Sub ApplyColorToSelected(b As Color)
-        For Each ctrl1 As CtrlWinClass In ControlCache(SpyNumber).Values
+        For Each ctrl1 As CtrlWinClass In ControlCache(FormIndex).Values
             If ctrl1.Selected Then
                 If ctrl1.tipo = 2 Then
                     If ctrl1.CustomAuxiliaryText.ToUpper = "RED" Then
@@ -96,16 +95,16 @@ Partial Friend Class DisplayController
     End Sub
 
     Public Function HasSelection() As Boolean
-        For Each ctrl1 As CtrlWinClass In ControlCache(SpyNumber).Values
+        For Each ctrl1 As CtrlWinClass In ControlCache(FormIndex).Values
             If ctrl1.Selected Then Return True
         Next
         Return False
     End Function
     Public Function CountSelected() As Short
         Dim Count As Short = 0
-        ' This returns 0 when no controls are cached for SpyNumber.
-        If ControlCache.ContainsKey(SpyNumber) Then
-            For Each ctrl1 As CtrlWinClass In ControlCache(SpyNumber).Values
+        ' This returns 0 when no controls are cached for FormIndex.
+        If ControlCache.ContainsKey(FormIndex) Then
+            For Each ctrl1 As CtrlWinClass In ControlCache(FormIndex).Values
                 If ctrl1.Selected Then Count += 1
             Next
         End If
@@ -141,8 +140,8 @@ Partial Friend Class DisplayController
         Do
             ctrl = Nothing
             continua = False
-            For Each x In ControlCache(SpyNumber).Keys
-                ControlCache(SpyNumber).TryGetValue(x, ctrl)
+            For Each x In ControlCache(FormIndex).Keys
+                ControlCache(FormIndex).TryGetValue(x, ctrl)
                 If ctrl.Selected Then
                     continua = True
                     Exit For
@@ -159,11 +158,11 @@ Partial Friend Class DisplayController
         End Sub
     Public Sub ResetState(selectFirst As Boolean)
 
-        RefreshPanelsInfoStrip(SpyNumber)
+        RefreshPanelsInfoStrip(FormIndex)
 
-        CalibrationTools.UpdateCommunicationEnabled(SpyNumber)
+        CalibrationTools.UpdateCommunicationEnabled(FormIndex)
 
-        CalibrationTools.RefreshWindowControls(SpyNumber)
+        CalibrationTools.RefreshWindowControls(FormIndex)
 
         KnobController.HandleKnobLinkState()
 
@@ -199,12 +198,12 @@ Partial Friend Class DisplayController
     ''' </summary>
     Public Sub Undo()
         Dim created As Boolean
-        If FormStates(SpyNumber).OperationIndex > 0 Then
+        If FormStates(FormIndex).OperationIndex > 0 Then
         PrepareOperation()
         Dim ctrlw0 As Control
         ' Str puts a leading space before a positive number, so Trim is needed for the key to
         ' match: operation 3 is read from "3", not " 3".
-        Dim newctrl As CtrlWinClass = CType(CType(UndoCollection(Trim(Str(FormStates(SpyNumber).OperationIndex))), UndoRedoClass).CtrlWinCfg.Clone, CtrlWinClass)
+        Dim newctrl As CtrlWinClass = CType(CType(UndoCollection(Trim(Str(FormStates(FormIndex).OperationIndex))), UndoRedoClass).CtrlWinCfg.Clone, CtrlWinClass)
         newctrl.CalibrazionePassaggio.ECTObjectGUID = "".ToCharArray
         Dim ctrlw1 As Control
         ' An updatable snapshot means the control must exist after this step, and a non-updatable
@@ -219,7 +218,7 @@ Partial Friend Class DisplayController
                 CalibrationTools.RequestCalibrationIfConfigured(newctrl)
                 CalibrationTools.RemoveComponentFromWindow(newctrl)
             End If
-            ControlCache(SpyNumber).Add(newctrl.ID, newctrl)
+            ControlCache(FormIndex).Add(newctrl.ID, newctrl)
             BuildControl(newctrl)
 
             ctrlw1 = New Control
@@ -227,12 +226,12 @@ Partial Friend Class DisplayController
             If created Then
                 ctrlw1.Visible = True
                 CreateOrUpdateControl(False, newctrl, -1, False, True, True)
-                FormStates(SpyNumber).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
+                FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
 
 
                 Select Case newctrl.tipo
                     Case 6
-                        KnobController.ApplyKnobRange(SpyNumber, newctrl)
+                        KnobController.ApplyKnobRange(FormIndex, newctrl)
                         ApplyKnobSettings(newctrl)
                 End Select
             End If
@@ -245,7 +244,7 @@ Partial Friend Class DisplayController
             End If
 
 
-            FormStates(SpyNumber).OperationIndex = FormStates(SpyNumber).OperationIndex - 1
+            FormStates(FormIndex).OperationIndex = FormStates(FormIndex).OperationIndex - 1
             UpdateUndoRedoMenu()
             ResetState(False)
 
@@ -265,11 +264,11 @@ Partial Friend Class DisplayController
     Public Sub Redo()
         Dim created As Boolean
         ' Nothing happens once OperationIndex has reached OperationCounter.
-        If FormStates(SpyNumber).OperationIndex < FormStates(SpyNumber).OperationCounter Then
+        If FormStates(FormIndex).OperationIndex < FormStates(FormIndex).OperationCounter Then
         PrepareOperation()
-        FormStates(SpyNumber).OperationIndex = FormStates(SpyNumber).OperationIndex + 1
+        FormStates(FormIndex).OperationIndex = FormStates(FormIndex).OperationIndex + 1
         Dim ctrlw0 As Control
-        Dim newctrl As CtrlWinClass = CType(CType(RedoCollection(Trim(Str(FormStates(SpyNumber).OperationIndex))), UndoRedoClass).CtrlWinCfg.Clone, CtrlWinClass)
+        Dim newctrl As CtrlWinClass = CType(CType(RedoCollection(Trim(Str(FormStates(FormIndex).OperationIndex))), UndoRedoClass).CtrlWinCfg.Clone, CtrlWinClass)
         newctrl.CalibrazionePassaggio.ECTObjectGUID = "".ToCharArray
         Dim ctrlw1 As Control
         If newctrl.CtrlAggiornabile Then
@@ -280,7 +279,7 @@ Partial Friend Class DisplayController
                 CalibrationTools.RequestCalibrationIfConfigured(newctrl)
                 CalibrationTools.RemoveComponentFromWindow(newctrl)
             End If
-            ControlCache(SpyNumber).Add(newctrl.ID, newctrl)
+            ControlCache(FormIndex).Add(newctrl.ID, newctrl)
             BuildControl(newctrl)
 
             ctrlw1 = New Control
@@ -288,12 +287,12 @@ Partial Friend Class DisplayController
             If created Then
                 ctrlw1.Visible = True
                 CreateOrUpdateControl(True, newctrl, -1, False, True, True)
-                FormStates(SpyNumber).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
+                FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
 
 
                 Select Case newctrl.tipo
                     Case 6
-                        KnobController.ApplyKnobRange(SpyNumber, newctrl)
+                        KnobController.ApplyKnobRange(FormIndex, newctrl)
                         ApplyKnobSettings(newctrl)
                 End Select
             End If
@@ -321,7 +320,7 @@ Partial Friend Class DisplayController
         ' An item stays visible only while some updatable control shows that measure.
         For i = 1 To UBound(LineConfigs)
             found = False
-            For Each ctrl In ControlCache(SpyNumber).Values
+            For Each ctrl In ControlCache(FormIndex).Values
                 If ctrl.CtrlAggiornabile Then
                     If ctrl.DbMisBasePuro_get = LineConfigs(i).MeasureName Then
                         found = True
@@ -341,7 +340,7 @@ Partial Friend Class DisplayController
 
         ' If several entries share a measure name, a control keeps the highest matching index.
         For i = 1 To UBound(LineConfigs)
-            For Each ctrl In ControlCache(SpyNumber).Values
+            For Each ctrl In ControlCache(FormIndex).Values
                 If ctrl.CtrlAggiornabile Then
                     If ctrl.DbMisBasePuro_get = LineConfigs(i).MeasureName Then
                         ctrl.CommIdListIndex = i
@@ -365,10 +364,10 @@ Partial Friend Class DisplayController
         ' compared with the placement saved in the database file. The check is skipped in
         ' diagnostic mode unless the submode is calibration.
         If (Not Modified And (Not isDiagnosticMode Or _
-        (FormStates(SpyNumber).Sottomodalita_comunicazione = _
+        (FormStates(FormIndex).Sottomodalita_comunicazione = _
         DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE))) Then
             Dim RequestHeader As String
-            If FormStates(SpyNumber).Sottomodalita_comunicazione = _
+            If FormStates(FormIndex).Sottomodalita_comunicazione = _
                 DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
                 ' Calibration screens keep their placement in the .CDB file and others in the .WDB
                 ' file, named after DatabaseName under Databasepath.
@@ -377,19 +376,19 @@ Partial Friend Class DisplayController
                 RequestHeader = ".WDB"
             End If
 
-            If CalibrationTools.ReadWindowPlacement(Trim(FormStates(SpyNumber).Databasepath) _
-            + "\" + Trim(FormStates(SpyNumber).DatabaseName) _
+            If CalibrationTools.ReadWindowPlacement(Trim(FormStates(FormIndex).Databasepath) _
+            + "\" + Trim(FormStates(FormIndex).DatabaseName) _
              + RequestHeader, leftPos, topPos, widthVal, heightVal) Then
-                If topPos <> ItemControllers(SpyNumber).GetChildTop() Or _
-                    leftPos <> ItemControllers(SpyNumber).GetChildLeft() Or _
-                    heightVal <> ItemControllers(SpyNumber).GetChildHeight() Or _
-                    widthVal <> ItemControllers(SpyNumber).GetChildWidth() _
+                If topPos <> ItemControllers(FormIndex).GetChildTop() Or _
+                    leftPos <> ItemControllers(FormIndex).GetChildLeft() Or _
+                    heightVal <> ItemControllers(FormIndex).GetChildHeight() Or _
+                    widthVal <> ItemControllers(FormIndex).GetChildWidth() _
                     Then
                     ' In calibration the new placement is saved at once without asking; otherwise
                     ' Modified is set so the prompt below is shown.
-                    If FormStates(SpyNumber).Sottomodalita_comunicazione = _
+                    If FormStates(FormIndex).Sottomodalita_comunicazione = _
                         DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
-                        CalibrationTools.OpenOrSaveDatabase(SpyNumber, False, False)
+                        CalibrationTools.OpenOrSaveDatabase(FormIndex, False, False)
                     Else
                         Modified = True
                     End If
@@ -400,7 +399,7 @@ Partial Friend Class DisplayController
         End If
 
         ' A frozen screen is never prompted for or saved here.
-        If Modified And Not FormStates(SpyNumber).Frozen Then
+        If Modified And Not FormStates(FormIndex).Frozen Then
             Dim options As MsgBoxStyle
             ' Cancel is offered only when neither CalibrationTools.IsVisibleState nor a fallback
             ' screen is set. With Yes/No, cancelled always stays False.
@@ -430,7 +429,7 @@ Partial Friend Class DisplayController
 
             risultato = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, options, 9, objrepname)
             If risultato = MsgBoxResult.Yes Then
-                CalibrationTools.OpenOrSaveDatabase(SpyNumber, False, False)
+                CalibrationTools.OpenOrSaveDatabase(FormIndex, False, False)
 
             End If
 

@@ -30,7 +30,7 @@ Partial Friend Class DisplayController
 
         ' Edit mode is switched off while a value editor is open. BeginMoveSelection turns it back
         ' on.
-        If FormStates(WindowIndex).Modifica_Abilitata Then
+        If FormStates(FormIndex).Modifica_Abilitata Then
             ToggleEditMode()
         End If
 
@@ -176,7 +176,7 @@ Partial Friend Class DisplayController
         Else
 
             Freedom_Slider.Name = "Slif" & MyctrlWin.MyKeyInCollection
-            Freedom_Slider.SetWindowIndexAndControlKey(WindowIndex, MyctrlWin.MyKeyInCollection)
+            Freedom_Slider.SetWindowIndexAndControlKey(FormIndex, MyctrlWin.MyKeyInCollection)
 
             Freedom_Slider.TabStop = False
             Freedom_Slider.Visible = False
@@ -314,7 +314,7 @@ Partial Friend Class DisplayController
         Dim Modifica_avvenuta As Boolean = False
         Dim AtLeastOne As Boolean = False
 
-        For Each ctrlWin_from_Collection As CtrlWinClass In ControlCache(WindowIndex).Values
+        For Each ctrlWin_from_Collection As CtrlWinClass In ControlCache(FormIndex).Values
 
             'REALIZZO MODIFICA?
             If (ctrlWin_from_Collection.Selected And AlignSelected) _
@@ -335,9 +335,9 @@ Partial Friend Class DisplayController
                     ctrlWin_from_Collection.LarghezzaTestoV = 0
                     Select Case ctrlWin_from_Collection.tipo
                         Case 6
-                            KnobController.RecalculateKnobRange(WindowIndex, ctrlWin_from_Collection)
+                            KnobController.RecalculateKnobRange(FormIndex, ctrlWin_from_Collection)
                         Case 5
-                            PollingModule.ComputeGaugeScale(WindowIndex, ctrlWin_from_Collection)
+                            PollingModule.ComputeGaugeScale(FormIndex, ctrlWin_from_Collection)
                     End Select
                     Controllo_tipo_misura_update_MyValueText(True, ctrlWin_from_Collection, -1, False, True, True)
 
@@ -360,8 +360,8 @@ Partial Friend Class DisplayController
         ' one control was reloaded.
         If AtLeastOne Then
             'forza la veloce rinfrescata del controllo device diverso
-            FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
-            CalibrationTools.UpdateCommunicationEnabled(WindowIndex)
+            FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
+            CalibrationTools.UpdateCommunicationEnabled(FormIndex)
             KnobController.HandleKnobLinkState()
             UpdateStatusItems()
             Modified(True)
@@ -383,8 +383,8 @@ Partial Friend Class DisplayController
     End Sub
 
     Public Sub PushUndoState(ByVal MyctrlWin As CtrlWinClass)
-        FormStates(WindowIndex).OperationCounter = FormStates(WindowIndex).OperationIndex + 1
-        FormStates(WindowIndex).OperationIndex = FormStates(WindowIndex).OperationCounter
+        FormStates(FormIndex).OperationCounter = FormStates(FormIndex).OperationIndex + 1
+        FormStates(FormIndex).OperationIndex = FormStates(FormIndex).OperationCounter
         Dim MyMoViEdIt As New UndoRedoClass
         MyMoViEdIt.CtrlWinCfg = MyctrlWin.Clone
         Dim totitems As Integer = UndoCollection.Count
@@ -392,12 +392,12 @@ Partial Friend Class DisplayController
         ' new index upward are a redo branch and are dropped before appending. Example: 5 entries,
         ' index was 2, new index 3: positions 5, 4 and 3 are removed and the snapshot is added
         ' under key "3".
-        For numelem As Integer = totitems To FormStates(WindowIndex).OperationIndex Step -1
+        For numelem As Integer = totitems To FormStates(FormIndex).OperationIndex Step -1
             UndoCollection.Remove(numelem)
         Next
         ' Str puts a leading space before positive numbers, so Trim is needed for the key to read
         ' "3" rather than " 3".
-        UndoCollection.Add(MyMoViEdIt, Trim(Str(FormStates(WindowIndex).OperationIndex)))
+        UndoCollection.Add(MyMoViEdIt, Trim(Str(FormStates(FormIndex).OperationIndex)))
     End Sub
 
 
@@ -405,8 +405,8 @@ Partial Friend Class DisplayController
         ' Removes the last undo entry and steps the index back by one. Call this only directly
         ' after PushUndoState for the same operation.
         UndoCollection.Remove(UndoCollection.Count)
-        FormStates(WindowIndex).OperationCounter = FormStates(WindowIndex).OperationIndex - 1
-        FormStates(WindowIndex).OperationIndex = FormStates(WindowIndex).OperationCounter
+        FormStates(FormIndex).OperationCounter = FormStates(FormIndex).OperationIndex - 1
+        FormStates(FormIndex).OperationIndex = FormStates(FormIndex).OperationCounter
     End Sub
 
     Public Sub PushRedoState(ByVal MyctrlWin As CtrlWinClass)
@@ -415,13 +415,13 @@ Partial Friend Class DisplayController
         Dim totitems As Integer = RedoCollection.Count
         ' The index is not incremented here, so the redo snapshot goes under the same key as the
         ' undo snapshot pushed just before for this control.
-        For numelem As Integer = totitems To FormStates(WindowIndex).OperationIndex Step -1
+        For numelem As Integer = totitems To FormStates(FormIndex).OperationIndex Step -1
             RedoCollection.Remove(numelem)
         Next
         ' If the keyed Add fails, the message is logged and this redo snapshot is dropped instead
         ' of aborting the edit.
         Try
-            RedoCollection.Add(MyMoViEdIt, Trim(Str(FormStates(WindowIndex).OperationIndex)))
+            RedoCollection.Add(MyMoViEdIt, Trim(Str(FormStates(FormIndex).OperationIndex)))
         Catch ex As System.Exception
             SuperDebugPrint(ex.Message)
         End Try
@@ -486,7 +486,7 @@ Partial Friend Class DisplayController
     Public Sub BeginMoveSelection()
         ' A move is not started in calibration communication mode, while locked, or while an
         ' alignment is pending.
-        If FormStates(WindowIndex).Sottomodalita_comunicazione = DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then Exit Sub
+        If FormStates(FormIndex).Sottomodalita_comunicazione = DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then Exit Sub
         If IsLocked Then Exit Sub
         If CalibrationTools.IsLocked Then Exit Sub
         If CalibrationTools.IsRunning Then Exit Sub
@@ -500,7 +500,7 @@ Partial Friend Class DisplayController
 
 
         'resetta gli OverlapControl
-        For Each ctrlwin As CtrlWinClass In ControlCache(WindowIndex).Values
+        For Each ctrlwin As CtrlWinClass In ControlCache(FormIndex).Values
             If ctrlwin.Selected Then
                 Dim ctrl As System.Windows.Forms.Control = New System.Windows.Forms.Control
                 Dim bFound As Boolean
@@ -518,7 +518,7 @@ Partial Friend Class DisplayController
 
         CoverSelectionResize(MyX_del_rettangolo_dei_controlli_selezionati, MyY_del_rettangolo_dei_controlli_selezionati, MyLarg_del_rettangolo_dei_controlli_selezionati, MyHeig_del_rettangolo_dei_controlli_selezionati)
 
-        For Each ctrlWin As CtrlWinClass In ControlCache(WindowIndex).Values
+        For Each ctrlWin As CtrlWinClass In ControlCache(FormIndex).Values
             If ctrlWin.Selected Then
                 'punto di riferimento:  per ogni punto di riferimento
                 ctrlWin.dx_vertice_selezione = ctrlWin.posx - MyX_del_rettangolo_dei_controlli_selezionati * AppContext.UnitadiMisuraAsseX
@@ -537,7 +537,7 @@ Partial Friend Class DisplayController
         CalibrationTools.HookConfig.miny = MyY_del_rettangolo_dei_controlli_selezionati
         CalibrationTools.HookConfig.maxy = MyY_del_rettangolo_dei_controlli_selezionati + MyHeig_del_rettangolo_dei_controlli_selezionati
         CalibrationTools.HookConfig.maxx = MyX_del_rettangolo_dei_controlli_selezionati + MyLarg_del_rettangolo_dei_controlli_selezionati
-        CalibrationTools.Offset = WindowIndex
+        CalibrationTools.Offset = FormIndex
 
         FrontPictureBox.SendToBack()
         FrontPictureBox.Show()
@@ -548,12 +548,12 @@ Partial Friend Class DisplayController
         CalibrationTools.IsLocked = True
         AppContext.SetStatusText(MenuItemResolver.ResolveMenuItem("StatusBar_frmWinEditor", "DESTPOINT"))
 
-        If Not FormStates(WindowIndex).Modifica_Abilitata Then ToggleEditMode()
+        If Not FormStates(FormIndex).Modifica_Abilitata Then ToggleEditMode()
     End Sub
 
     Public Sub MoveSelectedItems(ByVal actionX As Integer, ByVal actionY As Integer, Optional ByVal undorefresh As Boolean = False)
 
-        For Each ctrlwincfg_temp As CtrlWinClass In ControlCache(WindowIndex).Values
+        For Each ctrlwincfg_temp As CtrlWinClass In ControlCache(FormIndex).Values
             If ctrlwincfg_temp.Selected Then
                 If AreLineSettingsCompatible(ctrlwincfg_temp) Then
                     PushUndoState(ctrlwincfg_temp)
@@ -629,7 +629,7 @@ Partial Friend Class DisplayController
 
         CoverSelectionResize(MyX_del_rettangolo_dei_controlli_selezionati, MyY_del_rettangolo_dei_controlli_selezionati, MyLarg_del_rettangolo_dei_controlli_selezionati, MyHeig_del_rettangolo_dei_controlli_selezionati)
 
-        For Each ctrlWin As CtrlWinClass In ControlCache(WindowIndex).Values
+        For Each ctrlWin As CtrlWinClass In ControlCache(FormIndex).Values
             If ctrlWin.Selected Then
                 'punto di riferimento:  per ogni punto di riferimento
                 ctrlWin.dx_vertice_selezione = ctrlWin.posx - MyX_del_rettangolo_dei_controlli_selezionati * AppContext.UnitadiMisuraAsseX
@@ -647,7 +647,7 @@ Partial Friend Class DisplayController
         CalibrationTools.HookConfig.miny = MyY_del_rettangolo_dei_controlli_selezionati
         CalibrationTools.HookConfig.maxy = MyY_del_rettangolo_dei_controlli_selezionati + MyHeig_del_rettangolo_dei_controlli_selezionati
         CalibrationTools.HookConfig.maxx = MyX_del_rettangolo_dei_controlli_selezionati + MyLarg_del_rettangolo_dei_controlli_selezionati
-        CalibrationTools.Offset = WindowIndex
+        CalibrationTools.Offset = FormIndex
 
         FrontPictureBox.SendToBack()
         FrontPictureBox.Show()

@@ -101,45 +101,45 @@ Namespace VEAXKUri1SumupvQThgK
             ' gathered during this call.
             missingNames.Clear()
             Dim Risultato As Boolean = True
-            If MelriZaCommonModule.FormStates(WindowIndex).Base.DeviceCompleFileName_full = "" Then
+            If MelriZaCommonModule.FormStates(FormIndex).Base.DeviceCompleFileName_full = "" Then
                 Return False
             End If
             Dim Coord_X = 0
             Dim Coord_Y = 0
             Dim maxLargh = 0
             ' If setCurrentDtb fails, no control is laid out and the result stays True.
-            If MelriZaCommonModule.FormStates(WindowIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, MelriZaCommonModule.FormStates(WindowIndex).Base.DeviceCompleFileName_full, AppContext.AppContext.DeviceCatalog) Then
+            If MelriZaCommonModule.FormStates(FormIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, MelriZaCommonModule.FormStates(FormIndex).Base.DeviceCompleFileName_full, AppContext.AppContext.DeviceCatalog) Then
                 Dim DeviceNameOUTPUT As String = ""
                 Dim NO_MACHING_ASSOCIATION_FOUND = False
-                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, NO_MACHING_ASSOCIATION_FOUND, True, True, MelriZaCommonModule.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, _
-                                                            MelriZaCommonModule.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, _
-                                                            MelriZaCommonModule.FormStates(WindowIndex).Base.DeviceCompleFileName_full, DeviceNameOUTPUT)
+                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, NO_MACHING_ASSOCIATION_FOUND, True, True, MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, _
+                                                            MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, _
+                                                            MelriZaCommonModule.FormStates(FormIndex).Base.DeviceCompleFileName_full, DeviceNameOUTPUT)
 
-                CalibrationTools.LoadColorSettings(MelriZaCommonModule.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
+                CalibrationTools.LoadColorSettings(MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
                 Dim dtb As DataTable
                 ' 103 selects values, 104 curves and 105 maps; any other type returns False before
                 ' any control is touched.
-                Select Case MelriZaCommonModule.FormStates(WindowIndex).CalibrationListType
+                Select Case MelriZaCommonModule.FormStates(FormIndex).CalibrationListType
                     Case 103
-                        dtb = MelriZaCommonModule.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationValues")
+                        dtb = MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationValues")
                     Case 104
-                        dtb = MelriZaCommonModule.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationCurves")
+                        dtb = MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationCurves")
                     Case 105
-                        dtb = MelriZaCommonModule.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationMaps")
+                        dtb = MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationMaps")
                     Case Else
                         Risultato = False
                         Return Risultato
                 End Select
                 Dim MaxLargh_specifica = 0
                 Dim ControlFound As Boolean
-                For Each CtrlWin In MelriZaCommonModule.ControlCache(WindowIndex).Values
+                For Each CtrlWin In MelriZaCommonModule.ControlCache(FormIndex).Values
                     CtrlWin.DbMisBasePuro_set(DeviceNameOUTPUT)
-                    If TryLoadCalibration(AppContext.AppContext.MainForm, CtrlWin, dtb, MelriZaCommonModule.FormStates(WindowIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, DeviceNameOUTPUT) = False Then
+                    If TryLoadCalibration(AppContext.AppContext.MainForm, CtrlWin, dtb, MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, DeviceNameOUTPUT) = False Then
                         missingNames.Add(CtrlWin.VarAddressAndSize.VarSource.FactoryName)
                         ' A missing value still gets a control, retyped to 110 and titled with its
                         ' factory name. A missing curve ends the loop with False, and a missing
                         ' map returns at once.
-                        Select Case MelriZaCommonModule.FormStates(WindowIndex).CalibrationListType
+                        Select Case MelriZaCommonModule.FormStates(FormIndex).CalibrationListType
                             Case 103
                                 CtrlWin.tipo = 110
                                 CtrlWin.CustomTitle = CtrlWin.VarAddressAndSize.VarSource.FactoryName
@@ -156,7 +156,7 @@ Namespace VEAXKUri1SumupvQThgK
                         End Select
 
                     Else
-                        CtrlWin.tipo = MelriZaCommonModule.FormStates(WindowIndex).CalibrationListType
+                        CtrlWin.tipo = MelriZaCommonModule.FormStates(FormIndex).CalibrationListType
                         CtrlWin.AbilitatoAllaComunicazione = True
                     End If
                     ' Positions are in grid units; for example, Coord_Y 32 with GridSizeX 2 gives
