@@ -25,7 +25,7 @@ Partial Friend Class DisplayController
         ' is touched.
         If (PollingModule.UseAsyncReads And PollingModule.ScanStage <> 2) Then Return
 
-        For Each CtrlMsg In MelriZaCommonModule.ControlCache(CInt(windowindex)).Values
+        For Each CtrlMsg In MelriZaCommonModule.ControlCache(CInt(FormIndex)).Values
 
             ' These are fresh per control because the focus search below may clear them for this
             ' control alone.
@@ -39,7 +39,7 @@ Partial Friend Class DisplayController
             If CtrlMsg.tipo <> TalvaLor.MiscEnum.TipoControllo.Grafico Then
                 ' A frozen window authorizes every non-chart control whatever the edit permissions
                 ' are.
-                If (MelriZaCommonModule.FormStates(CInt(windowindex)).Frozen = True) Then
+                If (MelriZaCommonModule.FormStates(CInt(FormIndex)).Frozen = True) Then
                     CtrlMsg.Autorizzato = True
                 Else
                     Select Case CtrlMsg.tipo
@@ -83,7 +83,7 @@ Partial Friend Class DisplayController
                                     ' application ID. If that other control has focus, this one
                                     ' stops sending and drops its forced default, so only the
                                     ' focused control drives the variable.
-                                    If windowindex <> CalibrationTools.ActiveWindowIndex Or MelriZaCommonModule.FormStates(CInt(windowindex)).Oggetto_focusato <> CtrlMsg.ID Then
+                                    If FormIndex <> CalibrationTools.ActiveWindowIndex Or MelriZaCommonModule.FormStates(CInt(FormIndex)).Oggetto_focusato <> CtrlMsg.ID Then
                                         For Each ObjGroup As Dictionary(Of Integer, TalvaLor.CtrlWinClass) In MelriZaCommonModule.ControlCache.Values
                                             For Each CtrlMsgPot As TalvaLor.CtrlWinClass In ObjGroup.Values
                                                 If (CtrlMsgPot.MyKeyInCollection <> CtrlMsg.MyKeyInCollection) Then
@@ -315,7 +315,7 @@ Partial Friend Class DisplayController
 
                     ' Only display and calibration submodes update widgets here. Strip chart mode
                     ' is handled once after the loop.
-                    If MelriZaCommonModule.FormStates(CInt(windowindex)).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY Or MelriZaCommonModule.FormStates(CInt(windowindex)).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
+                    If MelriZaCommonModule.FormStates(CInt(FormIndex)).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY Or MelriZaCommonModule.FormStates(CInt(FormIndex)).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
 
                         Select Case CtrlMsg.tipo
                             Case TalvaLor.MiscEnum.TipoControllo.Potenziometro
@@ -622,8 +622,8 @@ Partial Friend Class DisplayController
 
             ' This comparison runs for every control in the window, even charts and controls that
             ' are not updatable.
-            If MelriZaCommonModule.ItemControllers(CInt(windowindex)).EditorsByKey.ContainsKey(CtrlMsg.MyKeyInCollection) Then
-                Dim AnalizzatoreTemp As MelriZa.ValueWriterClass = MelriZaCommonModule.ItemControllers(CInt(windowindex)).EditorsByKey(CtrlMsg.MyKeyInCollection)
+            If MelriZaCommonModule.ItemControllers(CInt(FormIndex)).EditorsByKey.ContainsKey(CtrlMsg.MyKeyInCollection) Then
+                Dim AnalizzatoreTemp As MelriZa.ValueWriterClass = MelriZaCommonModule.ItemControllers(CInt(FormIndex)).EditorsByKey(CtrlMsg.MyKeyInCollection)
                 Dim EditFreedomTextBox As TextBox = AnalizzatoreTemp.EditFreedomTextBox
                 Dim EditFreedomSlider As MelriZa.Controllo_SliderDouble = AnalizzatoreTemp.EditFreedomSlider
                 Dim UGauge As MelriZa.Controllo_tipo_misura
@@ -675,7 +675,7 @@ Partial Friend Class DisplayController
 
         Next
 
-        If MelriZaCommonModule.FormStates(CInt(windowindex)).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then
+        If MelriZaCommonModule.FormStates(CInt(FormIndex)).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then
             If PollingModule.ScanStage = 2 Then ChartPane.GiveMeStripChartValues()
         End If
 
