@@ -425,7 +425,7 @@ Namespace ApplicationRuntime
             For Each windowControls As Dictionary(Of Integer, CtrlWinClass) In MelriZaCommonModule.ControlCache.Values
                 For Each control In windowControls.Values
                     windowIndex = control.windowindex
-                    If MelriZaCommonModule.ItemControllers(windowIndex).TabName = "" Or MelriZaCommonModule.ItemControllers(windowIndex).TabName = ActiveWindowProvider.GetActiveTabName() Or MelriZaCommonModule.ItemControllers(windowIndex).TabName = MainWindowModule.GetHiddenTabName() Or (AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Or AppContext.AppContext.AlarmManager.AlarmIsBeingConfigured) Or LogService.IsContinuousLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable And Not MelriZaCommonModule.ItemControllers(windowIndex).IsFlagged Or LogService.IsTriggerLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable And MelriZaCommonModule.ItemControllers(windowIndex).IsFlagged Or ForceRefresh Then
+                    If MelriZaCommonModule.ItemControllers(windowIndex).PageKey = "" Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = ActiveWindowProvider.GetActiveTabName() Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = MainWindowModule.GetHiddenTabName() Or (AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Or AppContext.AppContext.AlarmManager.AlarmIsBeingConfigured) Or LogService.IsContinuousLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable And Not MelriZaCommonModule.ItemControllers(windowIndex).IsFlagged Or LogService.IsTriggerLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable And MelriZaCommonModule.ItemControllers(windowIndex).IsFlagged Or ForceRefresh Then
                         deviceName = control.DbMisBasePuro_get()
                         ' deviceName is set above even when the device is not planned, so the
                         ' reference-channel reads below use this control's device.
@@ -808,13 +808,13 @@ Namespace ApplicationRuntime
             Dim calibrationArray As MelriZa.Controllo_tipo_CalibrationArray
             For windowIndex = 0 To UBound(MelriZaCommonModule.FormStates)
                 If MelriZaCommonModule.FormStates(windowIndex).Loaded Then
-                    If MelriZaCommonModule.ItemControllers(windowIndex).TabName = "" Or MelriZaCommonModule.ItemControllers(windowIndex).TabName = ActiveWindowProvider.GetActiveTabName() Or MelriZaCommonModule.ItemControllers(windowIndex).TabName = MainWindowModule.GetHiddenTabName() Then
+                    If MelriZaCommonModule.ItemControllers(windowIndex).PageKey = "" Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = ActiveWindowProvider.GetActiveTabName() Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = MainWindowModule.GetHiddenTabName() Then
                         arrayRefAddress = New AddressS
                         If MelriZaCommonModule.FormStates(windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
                             For Each arrayControl In MelriZaCommonModule.ControlCache(windowIndex).Values
                                 Select Case arrayControl.tipo
                                     Case 104, 105
-                                        calibrationArray = MelriZaCommonModule.ItemControllers(arrayControl.windowindex).FindCalibrationArray(arrayControl.MyKeyInCollection, arrayFound)
+                                        calibrationArray = MelriZaCommonModule.ItemControllers(arrayControl.windowindex).GetCalibrationArray(arrayControl.MyKeyInCollection, arrayFound)
                                         If calibrationArray.animation_requested Then
                                             If MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP1 IsNot Nothing Then
                                                 If MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP1.TemporaryChannelID <> "" Then
@@ -852,12 +852,12 @@ Namespace ApplicationRuntime
 
             For windowIndex = 0 To UBound(MelriZaCommonModule.FormStates)
                 If MelriZaCommonModule.FormStates(windowIndex).Loaded Then
-                    If MelriZaCommonModule.ItemControllers(windowIndex).TabName = "" Or MelriZaCommonModule.ItemControllers(windowIndex).TabName = ActiveWindowProvider.GetActiveTabName() Or MelriZaCommonModule.ItemControllers(windowIndex).TabName = MainWindowModule.GetHiddenTabName() Or (AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Or AppContext.AppContext.AlarmManager.AlarmIsBeingConfigured) Or LogService.IsContinuousLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable Or LogService.IsTriggerLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable Then
+                    If MelriZaCommonModule.ItemControllers(windowIndex).PageKey = "" Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = ActiveWindowProvider.GetActiveTabName() Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = MainWindowModule.GetHiddenTabName() Or (AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Or AppContext.AppContext.AlarmManager.AlarmIsBeingConfigured) Or LogService.IsContinuousLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable Or LogService.IsTriggerLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable Then
                         If MelriZaCommonModule.FormStates(windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
                             For Each stabilityControl As CtrlWinClass In MelriZaCommonModule.ControlCache(windowIndex).Values
                                 Select Case stabilityControl.tipo
                                     Case 104, 105
-                                        Dim stabilityArray As MelriZa.Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(stabilityControl.windowindex).FindCalibrationArray(stabilityControl.MyKeyInCollection, stabilityArrayFound)
+                                        Dim stabilityArray As MelriZa.Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(stabilityControl.windowindex).GetCalibrationArray(stabilityControl.MyKeyInCollection, stabilityArrayFound)
                                         Dim formulaNames As List(Of String)
                                         ' Formulas are loaded once per window, before the first
                                         ' stability refresh that needs them.
@@ -1016,7 +1016,7 @@ Namespace ApplicationRuntime
             Dim readExtraChannels As Boolean
             For windowIndex = 0 To UBound(MelriZaCommonModule.FormStates)
                 If MelriZaCommonModule.FormStates(windowIndex).Loaded And MelriZaCommonModule.FormStates(windowIndex).QuantitaOggettiFinestra > 0 Then
-                    If MelriZaCommonModule.ItemControllers(windowIndex).TabName = "" Or MelriZaCommonModule.ItemControllers(windowIndex).TabName = ActiveWindowProvider.GetActiveTabName() Or MelriZaCommonModule.ItemControllers(windowIndex).TabName = MainWindowModule.GetHiddenTabName() Or (AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Or AppContext.AppContext.AlarmManager.AlarmIsBeingConfigured) Or LogService.IsContinuousLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable And Not MelriZaCommonModule.ItemControllers(windowIndex).IsFlagged Or LogService.IsTriggerLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable And MelriZaCommonModule.ItemControllers(windowIndex).IsFlagged Or ForceRefresh Then
+                    If MelriZaCommonModule.ItemControllers(windowIndex).PageKey = "" Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = ActiveWindowProvider.GetActiveTabName() Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = MainWindowModule.GetHiddenTabName() Or (AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Or AppContext.AppContext.AlarmManager.AlarmIsBeingConfigured) Or LogService.IsContinuousLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable And Not MelriZaCommonModule.ItemControllers(windowIndex).IsFlagged Or LogService.IsTriggerLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable And MelriZaCommonModule.ItemControllers(windowIndex).IsFlagged Or ForceRefresh Then
                         If MelriZaCommonModule.FormStates(windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
                             For Each arrayControl As CtrlWinClass In MelriZaCommonModule.ControlCache(windowIndex).Values
                                 If arrayControl.DbMisBasePuro_get() <> "" Then
@@ -1025,7 +1025,7 @@ Namespace ApplicationRuntime
                                 End If
                                 Select Case arrayControl.tipo
                                     Case 104, 105
-                                        Dim calibrationArray As MelriZa.Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(arrayControl.windowindex).FindCalibrationArray(arrayControl.MyKeyInCollection, arrayFound)
+                                        Dim calibrationArray As MelriZa.Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(arrayControl.windowindex).GetCalibrationArray(arrayControl.MyKeyInCollection, arrayFound)
                                         If calibrationArray.animation_requested And MelriZaCommonModule.FormStates(windowIndex).Base.Parola_Ok Then
                                             Dim arrayInfo As DeviceBlockInfo = plan(deviceName)
                                             arrayInfo.BaseCanId = MelriZaCommonModule.ItemControllers(windowIndex).GetEntryGroup(arrayControl.CommIdListIndex)
@@ -1130,7 +1130,7 @@ Namespace ApplicationRuntime
                                                             MelriZaCommonModule.ItemControllers(windowIndex).ReportArrayFailure(True, control, -1, False, True, True)
                                                         Else
                                                             If control.DaRefreshareInQuestoGiro Then
-                                                                Dim stabilityArray As MelriZa.Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(control.windowindex).FindCalibrationArray(control.MyKeyInCollection, stabilityArrayFound)
+                                                                Dim stabilityArray As MelriZa.Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(control.windowindex).GetCalibrationArray(control.MyKeyInCollection, stabilityArrayFound)
                                                                 If Not (CInt(stabilityArray.Stability) < 2) Then stabilityArray.Stability = CType(2, ECTConst.ArrayStabilitylevels)
                                                             End If
                                                         End If
@@ -1577,7 +1577,7 @@ Namespace ApplicationRuntime
                             End If
                         End If
                     Case 104, 105
-                        Dim calibrationArray As MelriZa.Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(control.windowindex).FindCalibrationArray(control.MyKeyInCollection, arrayFound)
+                        Dim calibrationArray As MelriZa.Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(control.windowindex).GetCalibrationArray(control.MyKeyInCollection, arrayFound)
                         If calibrationArray.Stability = CType(3, ECTConst.ArrayStabilitylevels) Then calibrationArray.Stability = CType(2, ECTConst.ArrayStabilitylevels)
                 End Select
             End If
@@ -1822,7 +1822,7 @@ Namespace ApplicationRuntime
                         If control.CtrlAggiornabile Then
                             Select Case control.tipo
                                 Case 104, 105
-                                    Dim calibrationArray As MelriZa.Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(control.windowindex).FindCalibrationArray(control.MyKeyInCollection, arrayFound)
+                                    Dim calibrationArray As MelriZa.Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(control.windowindex).GetCalibrationArray(control.MyKeyInCollection, arrayFound)
                                     calibrationArray.Stability = CType(0, ECTConst.ArrayStabilitylevels)
                                     calibrationArray.SetToolStripVettore(False)
                                     calibrationArray.SplitGridE2D.Visible = False

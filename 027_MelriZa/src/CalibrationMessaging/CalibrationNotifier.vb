@@ -199,7 +199,7 @@ Module CalibrationNotifier
                                         ' shown and the change has calibration type 1.
                                         If c.StoreMapVisibility And calibrationType = 1 Then
                                             Dim trovatoPotenziometro As Boolean
-                                            Dim tabella As Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(index).GetPotentiometer(c.MyKeyInCollection, trovatoPotenziometro)
+                                            Dim tabella As Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(index).FindPotentiometer(c.MyKeyInCollection, trovatoPotenziometro)
                                             ' A zero-size data row has no range to test.
                                             If tabella.DataRow_Size > 0 Then
                                                 Dim IIniz As UInt64 = CType(tabella.iniziotabella + tabella.DataRow_OffsetByte, UInt64)

@@ -229,10 +229,10 @@ Module WorkspaceModule
                                     ' Window states are stored as numbers and mapped back with
                                     ' NumeroInWindowState on load.
                                     dr("WindowState") = ProcessAndWindowModule.WindowStateInNumero(MelriZaCommonModule.ItemControllers(intCounter).GetWindowState())
-                                    dr("Left") = MelriZaCommonModule.ItemControllers(intCounter).GetLeft()
-                                    dr("Top") = MelriZaCommonModule.ItemControllers(intCounter).GetTop()
-                                    dr("Right") = MelriZaCommonModule.ItemControllers(intCounter).GetRight()
-                                    dr("Bottom") = MelriZaCommonModule.ItemControllers(intCounter).GetBottom()
+                                    dr("Left") = MelriZaCommonModule.ItemControllers(intCounter).GetChildLeft()
+                                    dr("Top") = MelriZaCommonModule.ItemControllers(intCounter).GetChildTop()
+                                    dr("Right") = MelriZaCommonModule.ItemControllers(intCounter).GetChildRight()
+                                    dr("Bottom") = MelriZaCommonModule.ItemControllers(intCounter).GetChildBottom()
                                 End With
                             Catch ex As Exception
                                 CommonModuleAC.SuperDebugPrint("catch")
@@ -266,10 +266,10 @@ Module WorkspaceModule
                                     End If
                                     dr("DisplayCalibrationName") = sTempName
                                     dr("WindowState") = ProcessAndWindowModule.WindowStateInNumero(MelriZaCommonModule.ItemControllers(intCounter).GetWindowState())
-                                    dr("Left") = MelriZaCommonModule.ItemControllers(intCounter).GetLeft()
-                                    dr("Top") = MelriZaCommonModule.ItemControllers(intCounter).GetTop()
-                                    dr("Right") = MelriZaCommonModule.ItemControllers(intCounter).GetRight()
-                                    dr("Bottom") = MelriZaCommonModule.ItemControllers(intCounter).GetBottom()
+                                    dr("Left") = MelriZaCommonModule.ItemControllers(intCounter).GetChildLeft()
+                                    dr("Top") = MelriZaCommonModule.ItemControllers(intCounter).GetChildTop()
+                                    dr("Right") = MelriZaCommonModule.ItemControllers(intCounter).GetChildRight()
+                                    dr("Bottom") = MelriZaCommonModule.ItemControllers(intCounter).GetChildBottom()
                                 End With
                             Catch ex As Exception
                                 CommonModuleAC.SuperDebugPrint("catch")
@@ -443,7 +443,7 @@ Module WorkspaceModule
                         ' Windows on the hidden tab go to DisplayFloatingContents without a
                         ' PageIndex or BarIndex. All other windows keep their page and, in docked
                         ' mode, their bar.
-                        If MelriZaCommonModule.ItemControllers(intCounter).PageName <> MainWindowModule.GetHiddenTabName() Then
+                        If MelriZaCommonModule.ItemControllers(intCounter).PageKey <> MainWindowModule.GetHiddenTabName() Then
                             '----------------------------------------------------------------------------------------------------------------------------------
                             Try
                                 With ds.Tables("DisplayContents")
@@ -452,10 +452,10 @@ Module WorkspaceModule
                                     dr = .Rows(.Rows.Count - 1)
                                     ' PageIndex is the position in the full tab strip. On import
                                     ' it is used directly as an index into MainTabStrip.Tabs.
-                                    dr("PageIndex") = CalibrationTools.FindTabIndexByName(MelriZaCommonModule.ItemControllers(intCounter).PageName)
+                                    dr("PageIndex") = CalibrationTools.FindTabIndexByName(MelriZaCommonModule.ItemControllers(intCounter).PageKey)
                                     If MelriZaCommonModule.LastErrorCode = 1 Then
                                         Dim xUserControlTabContainer As UserControlTabContainer
-                                        xUserControlTabContainer = CalibrationTools.FindPageByKey(MelriZaCommonModule.ItemControllers(intCounter).PageName)
+                                        xUserControlTabContainer = CalibrationTools.FindPageByKey(MelriZaCommonModule.ItemControllers(intCounter).PageKey)
                                         dr("barIndex") = xUserControlTabContainer.GetBarIndexFromWindowIndex(intCounter)
                                     End If
                                     Dim sTempPath As String = MelriZaCommonModule.ItemControllers(intCounter).GetFormPath()
@@ -476,10 +476,10 @@ Module WorkspaceModule
                                     End If
                                     dr("DisplayName") = sTempName
                                     dr("WindowState") = ProcessAndWindowModule.WindowStateInNumero(MelriZaCommonModule.ItemControllers(intCounter).GetWindowState())
-                                    dr("Left") = MelriZaCommonModule.ItemControllers(intCounter).GetLeft()
-                                    dr("Top") = MelriZaCommonModule.ItemControllers(intCounter).GetTop()
-                                    dr("Right") = MelriZaCommonModule.ItemControllers(intCounter).GetRight()
-                                    dr("Bottom") = MelriZaCommonModule.ItemControllers(intCounter).GetBottom()
+                                    dr("Left") = MelriZaCommonModule.ItemControllers(intCounter).GetChildLeft()
+                                    dr("Top") = MelriZaCommonModule.ItemControllers(intCounter).GetChildTop()
+                                    dr("Right") = MelriZaCommonModule.ItemControllers(intCounter).GetChildRight()
+                                    dr("Bottom") = MelriZaCommonModule.ItemControllers(intCounter).GetChildBottom()
                                 End With
                             Catch ex As Exception
                                 CommonModuleAC.SuperDebugPrint("catch")
@@ -509,10 +509,10 @@ Module WorkspaceModule
                                     End If
                                     dr("DisplayName") = sTempName
                                     dr("WindowState") = ProcessAndWindowModule.WindowStateInNumero(MelriZaCommonModule.ItemControllers(intCounter).GetWindowState())
-                                    dr("Left") = MelriZaCommonModule.ItemControllers(intCounter).GetLeft()
-                                    dr("Top") = MelriZaCommonModule.ItemControllers(intCounter).GetTop()
-                                    dr("Right") = MelriZaCommonModule.ItemControllers(intCounter).GetRight()
-                                    dr("Bottom") = MelriZaCommonModule.ItemControllers(intCounter).GetBottom()
+                                    dr("Left") = MelriZaCommonModule.ItemControllers(intCounter).GetChildLeft()
+                                    dr("Top") = MelriZaCommonModule.ItemControllers(intCounter).GetChildTop()
+                                    dr("Right") = MelriZaCommonModule.ItemControllers(intCounter).GetChildRight()
+                                    dr("Bottom") = MelriZaCommonModule.ItemControllers(intCounter).GetChildBottom()
                                 End With
                             Catch ex As Exception
                                 CommonModuleAC.SuperDebugPrint("catch")
@@ -526,10 +526,10 @@ Module WorkspaceModule
                                 Dim dr As DataRow
                                 .Rows.Add()
                                 dr = .Rows(.Rows.Count - 1)
-                                dr("PageIndex") = CalibrationTools.FindTabIndexByName(MelriZaCommonModule.ItemControllers(intCounter).PageName)
+                                dr("PageIndex") = CalibrationTools.FindTabIndexByName(MelriZaCommonModule.ItemControllers(intCounter).PageKey)
                                 If MelriZaCommonModule.LastErrorCode = 1 Then
                                     Dim xUserControlTabContainer As UserControlTabContainer
-                                    xUserControlTabContainer = CalibrationTools.FindPageByKey(MelriZaCommonModule.ItemControllers(intCounter).PageName)
+                                    xUserControlTabContainer = CalibrationTools.FindPageByKey(MelriZaCommonModule.ItemControllers(intCounter).PageKey)
                                     dr("barIndex") = xUserControlTabContainer.GetBarIndexFromWindowIndex(intCounter)
                                 End If
                                 Dim sTempPath As String = MelriZaCommonModule.ItemControllers(intCounter).GetFormPath()
@@ -550,10 +550,10 @@ Module WorkspaceModule
                                 End If
                                 dr("DisplayCalibrationName") = sTempName
                                 dr("WindowState") = ProcessAndWindowModule.WindowStateInNumero(MelriZaCommonModule.ItemControllers(intCounter).GetWindowState())
-                                dr("Left") = MelriZaCommonModule.ItemControllers(intCounter).GetLeft()
-                                dr("Top") = MelriZaCommonModule.ItemControllers(intCounter).GetTop()
-                                dr("Right") = MelriZaCommonModule.ItemControllers(intCounter).GetRight()
-                                dr("Bottom") = MelriZaCommonModule.ItemControllers(intCounter).GetBottom()
+                                dr("Left") = MelriZaCommonModule.ItemControllers(intCounter).GetChildLeft()
+                                dr("Top") = MelriZaCommonModule.ItemControllers(intCounter).GetChildTop()
+                                dr("Right") = MelriZaCommonModule.ItemControllers(intCounter).GetChildRight()
+                                dr("Bottom") = MelriZaCommonModule.ItemControllers(intCounter).GetChildBottom()
                             End With
                         Catch ex As Exception
                             CommonModuleAC.SuperDebugPrint("catch")
@@ -698,15 +698,15 @@ Module WorkspaceModule
                                     If tempDisplayBaseIndex >= 0 Then
                                         MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetWindowState(ProcessAndWindowModule.NumeroInWindowState(CShort(dr("WindowState"))))
 
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetLeft(CInt(dr("Left")))
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetTop(CInt(dr("Top")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetChildLeft(CInt(dr("Left")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetChildTop(CInt(dr("Top")))
                                         ' Width and height are rebuilt from the stored edges. For
                                         ' example, Left 100 and Right 740 give a width of 640.
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetWidth(CInt(dr("Right")) - CInt(dr("Left")))
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetHeight(CInt(dr("Bottom")) - CInt(dr("Top")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetChildWidth(CInt(dr("Right")) - CInt(dr("Left")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetChildHeight(CInt(dr("Bottom")) - CInt(dr("Top")))
 
                                         ' Windows restored into the fixed area belong to no page.
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).PageName = ""
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).PageKey = ""
 
                                         ' The modified flag is reset, so the page is not offered
                                         ' for saving when it is next repositioned.
@@ -762,12 +762,12 @@ Module WorkspaceModule
                                     If tempDisplayBaseIndex >= 0 Then
                                         MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetWindowState(ProcessAndWindowModule.NumeroInWindowState(CShort(dr("WindowState"))))
 
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetLeft(CInt(dr("Left")))
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetTop(CInt(dr("Top")))
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetWidth(CInt(dr("Right")) - CInt(dr("Left")))
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetHeight(CInt(dr("Bottom")) - CInt(dr("Top")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetChildLeft(CInt(dr("Left")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetChildTop(CInt(dr("Top")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetChildWidth(CInt(dr("Right")) - CInt(dr("Left")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetChildHeight(CInt(dr("Bottom")) - CInt(dr("Top")))
 
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).PageName = ""
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).PageKey = ""
 
                                         MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetModified(False) 'lo stato di modificato va resettato in modo che al
                                         'successivo posizionamento non venga proposto il salvataggio di una pagina modificata
@@ -843,7 +843,7 @@ Module WorkspaceModule
         For j As Integer = 0 To MaxSubScreensIndex
             If MelriZaCommonModule.FormStates(j).Loaded Then
                 If MelriZaCommonModule.ItemControllers(j).IsOpen Then
-                    If MelriZaCommonModule.ItemControllers(j).PageName = ActiveWindowProvider.GetCurrentPageName() Then
+                    If MelriZaCommonModule.ItemControllers(j).PageKey = ActiveWindowProvider.GetCurrentPageName() Then
                         Dim xBar As DevComponents.DotNetBar.Bar = xUserControlTabContainer.GetBarFromWindowIndex(j)
                         If xBar.Visible = False Then
                             xBar.Visible = True
@@ -1075,12 +1075,12 @@ Module WorkspaceModule
                                     If tempDisplayBaseIndex >= 0 Then
                                         MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetWindowState(ProcessAndWindowModule.NumeroInWindowState(CShort(dr("WindowState"))))
 
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetLeft(CInt(dr("Left")))
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetTop(CInt(dr("Top")))
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetWidth(CInt(dr("Right")) - CInt(dr("Left")))
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetHeight(CInt(dr("Bottom")) - CInt(dr("Top")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetChildLeft(CInt(dr("Left")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetChildTop(CInt(dr("Top")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetChildWidth(CInt(dr("Right")) - CInt(dr("Left")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetChildHeight(CInt(dr("Bottom")) - CInt(dr("Top")))
 
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).PageName = MainWindowModule.MainTabStrip.Tabs(PageIndex).Name
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).PageKey = MainWindowModule.MainTabStrip.Tabs(PageIndex).Name
 
                                         ' Imported windows keep the modified state of their data,
                                         ' while windows restored into the fixed area are always
@@ -1146,12 +1146,12 @@ Module WorkspaceModule
                                     If tempDisplayBaseIndex >= 0 Then
                                         MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetWindowState(ProcessAndWindowModule.NumeroInWindowState(CShort(dr("WindowState"))))
 
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetLeft(CInt(dr("Left")))
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetTop(CInt(dr("Top")))
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetWidth(CInt(dr("Right")) - CInt(dr("Left")))
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetHeight(CInt(dr("Bottom")) - CInt(dr("Top")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetChildLeft(CInt(dr("Left")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetChildTop(CInt(dr("Top")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetChildWidth(CInt(dr("Right")) - CInt(dr("Left")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetChildHeight(CInt(dr("Bottom")) - CInt(dr("Top")))
 
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).PageName = MainWindowModule.GetHiddenTabName()
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).PageKey = MainWindowModule.GetHiddenTabName()
 
                                         MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetModified(MelriZaCommonModule.FormStates(tempDisplayBaseIndex).StatoDatiModificati)
                                     End If
@@ -1219,12 +1219,12 @@ Module WorkspaceModule
                                     If tempDisplayBaseIndex >= 0 Then
                                         MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetWindowState(ProcessAndWindowModule.NumeroInWindowState(CShort(dr("WindowState"))))
 
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetLeft(CInt(dr("Left")))
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetTop(CInt(dr("Top")))
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetWidth(CInt(dr("Right")) - CInt(dr("Left")))
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetHeight(CInt(dr("Bottom")) - CInt(dr("Top")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetChildLeft(CInt(dr("Left")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetChildTop(CInt(dr("Top")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetChildWidth(CInt(dr("Right")) - CInt(dr("Left")))
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetChildHeight(CInt(dr("Bottom")) - CInt(dr("Top")))
 
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).PageName = MainWindowModule.MainTabStrip.Tabs(PageIndex).Name
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).PageKey = MainWindowModule.MainTabStrip.Tabs(PageIndex).Name
                                         MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetModified(MelriZaCommonModule.FormStates(tempDisplayBaseIndex).StatoDatiModificati)
                                     End If
                                 Else
@@ -1298,7 +1298,7 @@ Module WorkspaceModule
                     ' The controller array can be shorter than FormStates, so indices beyond it
                     ' are skipped.
                     If MelriZaCommonModule.ItemControllers.Length > j Then
-                        If MelriZaCommonModule.ItemControllers(j).PageName = ActiveWindowProvider.GetCurrentPageName() Or MelriZaCommonModule.ItemControllers(j).PageName = MainWindowModule.GetHiddenTabName() Then
+                        If MelriZaCommonModule.ItemControllers(j).PageKey = ActiveWindowProvider.GetCurrentPageName() Or MelriZaCommonModule.ItemControllers(j).PageKey = MainWindowModule.GetHiddenTabName() Then
                             If MelriZaCommonModule.LastErrorCode = 1 Then
                                 Dim xUserControlTabContainer As UserControlTabContainer
                                 xUserControlTabContainer = CalibrationTools.FindPageByKey(ActiveWindowProvider.GetCurrentPageName())

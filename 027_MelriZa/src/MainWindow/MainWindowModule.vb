@@ -237,7 +237,7 @@ Module MainWindowModule
                                     For Each arrCtrl As CtrlWinClass In MelriZaCommonModule.ControlCache(formIndex).Values
                                         Select Case arrCtrl.tipo
                                             Case 104, 105
-                                                Dim calArray As Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(arrCtrl.windowindex).FindCalibrationArray(arrCtrl.MyKeyInCollection, isArrayFound)
+                                                Dim calArray As Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(arrCtrl.windowindex).GetCalibrationArray(arrCtrl.MyKeyInCollection, isArrayFound)
                                                 calArray.Stability = ECTConst.ArrayStabilitylevels.None
                                                 calArray.SetToolStripVettore(False)
                                                 calArray.SplitGridE2D.Visible = False
@@ -288,7 +288,7 @@ Module MainWindowModule
                                     For Each arrCtrl As CtrlWinClass In MelriZaCommonModule.ControlCache(formIndex).Values
                                         Select Case arrCtrl.tipo
                                             Case 104, 105
-                                                Dim calArray As Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(arrCtrl.windowindex).FindCalibrationArray(arrCtrl.MyKeyInCollection, isResetArrayFound)
+                                                Dim calArray As Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(arrCtrl.windowindex).GetCalibrationArray(arrCtrl.MyKeyInCollection, isResetArrayFound)
                                                 calArray.Stability = ECTConst.ArrayStabilitylevels.None
                                                 calArray.SetToolStripVettore(False)
                                                 calArray.SplitGridE2D.Visible = False
@@ -724,7 +724,7 @@ Module MainWindowModule
                 Dim indice As Integer = 0
                 For k As Integer = 0 To CShort(UBound(MelriZaCommonModule.FormStates))
                     If MelriZaCommonModule.FormStates(k).Loaded = True Then
-                        If MelriZaCommonModule.ItemControllers(k).PageName = unMdiChild.Name Then
+                        If MelriZaCommonModule.ItemControllers(k).PageKey = unMdiChild.Name Then
                             indice = indice + 1
                         End If
                     End If
@@ -905,11 +905,11 @@ Module MainWindowModule
 
                 ' Windows that are not fully loaded are closed only when they are not MDI children
                 ' or not real children; loaded windows are always closed.
-                If MelriZaCommonModule.ItemControllers(Idx).GetLoadStatus() <> CalibrationTools.LoadStatus.Loaded Then
+                If MelriZaCommonModule.ItemControllers(Idx).ResolveKind() <> CalibrationTools.LoadStatus.Loaded Then
                     blnclsException = Not MelriZaCommonModule.ItemControllers(Idx).IsMdiChild() Or Not MelriZaCommonModule.FormStates(Idx).RealChild
                 End If
 
-                If MelriZaCommonModule.ItemControllers(Idx).GetLoadStatus() = CalibrationTools.LoadStatus.Loaded Or blnclsException = True Then
+                If MelriZaCommonModule.ItemControllers(Idx).ResolveKind() = CalibrationTools.LoadStatus.Loaded Or blnclsException = True Then
                     Dim fclosing_ As New System.Windows.Forms.FormClosingEventArgs(CloseReason.ApplicationExitCall, False)
                     MelriZaCommonModule.ItemControllers(Idx).OnFormClosing(sender, fclosing_)
                     ' One window that cancels stops the loop. The windows already closed stay
@@ -1230,8 +1230,8 @@ Module MainWindowModule
 
         ' Windows with no page name are activated without changing tab. Selection of the control
         ' itself happens only in normal communication mode.
-        If MelriZaCommonModule.ItemControllers(iWinC).PageName <> "" Then
-            MainTabStrip.SelectedTab = MainTabStrip.Tabs.Item(MelriZaCommonModule.ItemControllers(iWinC).PageName)
+        If MelriZaCommonModule.ItemControllers(iWinC).PageKey <> "" Then
+            MainTabStrip.SelectedTab = MainTabStrip.Tabs.Item(MelriZaCommonModule.ItemControllers(iWinC).PageKey)
             MainTabStrip.RecalcLayout()
         End If
         CalibrationTools.ActivateWindowByIndex(iWinC)
@@ -1352,8 +1352,8 @@ Module MainWindowModule
             For Idx As Integer = 0 To CShort(UBound(MelriZaCommonModule.FormStates))
                 If MelriZaCommonModule.FormStates(Idx).Loaded Then
 
-                    If MelriZaCommonModule.ItemControllers(Idx).PageName = old_name Then
-                        MelriZaCommonModule.ItemControllers(Idx).PageName = strname
+                    If MelriZaCommonModule.ItemControllers(Idx).PageKey = old_name Then
+                        MelriZaCommonModule.ItemControllers(Idx).PageKey = strname
                     End If
 
                 End If
@@ -1391,9 +1391,9 @@ Module MainWindowModule
                 If MelriZaCommonModule.FormStates(bargood_cbnel_mntab).Loaded Then
                     ' First pass: hides windows that belong to another real page. Windows with no
                     ' page or on the hidden tab are left alone.
-                    If MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).PageName <> "" And _
-                        MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).PageName <> ActiveWindowProvider.GetActivePageKey() _
-                        And MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).PageName <> GetHiddenTabName() Then
+                    If MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).PageKey <> "" And _
+                        MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).PageKey <> ActiveWindowProvider.GetActivePageKey() _
+                        And MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).PageKey <> GetHiddenTabName() Then
                         MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).SetVisibleInPage(False)
                     End If
                 End If
@@ -1401,8 +1401,8 @@ Module MainWindowModule
 
             For bargood_cbnel_mntab = 0 To CShort(UBound(MelriZaCommonModule.FormStates))
                 If MelriZaCommonModule.FormStates(bargood_cbnel_mntab).Loaded Then
-                    If MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).PageName = ActiveWindowProvider.GetActivePageKey() Or _
-                    MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).PageName = GetHiddenTabName() Then
+                    If MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).PageKey = ActiveWindowProvider.GetActivePageKey() Or _
+                    MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).PageKey = GetHiddenTabName() Then
                         ' In the LastErrorCode 1 layout a window is shown through its bar in the
                         ' active page's container. Windows with no bar there are left unchanged.
                         If MelriZaCommonModule.LastErrorCode = 1 Then
@@ -1639,7 +1639,7 @@ Module MainWindowModule
 
             For CNTYOP As Integer = 0 To CShort(UBound(MelriZaCommonModule.FormStates))
                 If MelriZaCommonModule.FormStates(CNTYOP).Loaded = True Then
-                    If MelriZaCommonModule.ItemControllers(CNTYOP).PageName = ActiveWindowProvider.GetActivePageKey() Then
+                    If MelriZaCommonModule.ItemControllers(CNTYOP).PageKey = ActiveWindowProvider.GetActivePageKey() Then
                         tb = tb + 1
                     End If
                 End If
@@ -1652,7 +1652,7 @@ Module MainWindowModule
             For CNTYOP As Integer = 0 To UBound(MelriZaCommonModule.ItemControllers)
                 If MelriZaCommonModule.FormStates(CNTYOP).Loaded = True Then
                     If Not MelriZaCommonModule.ItemControllers(CNTYOP) Is Nothing Then
-                        If MelriZaCommonModule.ItemControllers(CNTYOP).PageName = ActiveWindowProvider.GetActivePageKey() Then
+                        If MelriZaCommonModule.ItemControllers(CNTYOP).PageKey = ActiveWindowProvider.GetActivePageKey() Then
                             MelriZaCommonModule.ItemControllers(CNTYOP).CloseWindow()
                         End If
                     End If
@@ -1702,8 +1702,8 @@ Module MainWindowModule
         ' the closing handler did not cancel, but the window is closed either way.
         For idxCurForm As Integer = 0 To CShort(UBound(MelriZaCommonModule.FormStates))
             If MelriZaCommonModule.FormStates(idxCurForm).Loaded = True Then
-                If MelriZaCommonModule.ItemControllers(idxCurForm).PageName <> "" Then
-                    If MainTabStrip.Tabs.Contains(MelriZaCommonModule.ItemControllers(idxCurForm).PageName) = False Then
+                If MelriZaCommonModule.ItemControllers(idxCurForm).PageKey <> "" Then
+                    If MainTabStrip.Tabs.Contains(MelriZaCommonModule.ItemControllers(idxCurForm).PageKey) = False Then
 
                         Dim dummycancel As New System.Windows.Forms.FormClosingEventArgs(CloseReason.None, False)
                         MelriZaCommonModule.ItemControllers(idxCurForm).OnFormClosing(e, dummycancel)

@@ -304,7 +304,7 @@ Partial Public Class frmProperties
 
         Dim ss_tp As Controllo_tipo_potenziometro
         Dim t As Boolean
-        ss_tp = MelriZaCommonModule.ItemControllers(cIndex).FindPotentiometerControl(controLocale.MyKeyInCollection, t)
+        ss_tp = MelriZaCommonModule.ItemControllers(cIndex).FindPotentiometer(controLocale.MyKeyInCollection, t)
         MelriZaCommonModule.ItemControllers(controLocale.windowindex).ResetCalibrationTables()
         ' The loaded flag is cleared after the reset and before the reload, so a True left from an
         ' earlier load cannot carry over into this one.

@@ -2440,7 +2440,7 @@ DownloadDone:
                         Select Case currentControl.tipo
 
                             Case 104
-                                Dim curveArray As MelriZa.Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(currentControl.windowindex).FindCalibrationArray(currentControl.MyKeyInCollection, found)
+                                Dim curveArray As MelriZa.Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(currentControl.windowindex).GetCalibrationArray(currentControl.MyKeyInCollection, found)
 
                                 If MelriZaCommonModule.IsGridVisible And curveArray.animation_referenceOK And curveArray.animation_activeVar And curveArray.animation_requested Then
                                     If MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP1.EsitoUltimaLettura Then
@@ -2524,7 +2524,7 @@ DownloadDone:
                                 End If
 
                             Case 105
-                                Dim cuboidArray As MelriZa.Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(currentControl.windowindex).FindCalibrationArray(currentControl.MyKeyInCollection, found)
+                                Dim cuboidArray As MelriZa.Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(currentControl.windowindex).GetCalibrationArray(currentControl.MyKeyInCollection, found)
 
                                 If MelriZaCommonModule.IsGridVisible And cuboidArray.animation_referenceOK And cuboidArray.animation_activeVar And cuboidArray.animation_requested Then
                                     If MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP1.EsitoUltimaLettura And MelriZaCommonModule.FormStates(windowIndex).ReferenceChannel_BP2.EsitoUltimaLettura Then

@@ -231,7 +231,7 @@ Namespace App.DeviceStatus
             For i As Short = 0 To UBound(FormStates)
                 If FormStates(i).Loaded Then
                     ' This assumes ItemControllers has an entry for every loaded FormStates slot.
-                    If ItemControllers(i).PageName = CalibrationData.ActiveWindowProvider.GetCurrentPageName() Then
+                    If ItemControllers(i).PageKey = CalibrationData.ActiveWindowProvider.GetCurrentPageName() Then
                         CountMatchingPages = CountMatchingPages + 1
                     End If
                 End If
@@ -313,8 +313,8 @@ Namespace App.DeviceStatus
 
                                         ' The tab is switched only when the page has a name and it
                                         ' differs from the current page.
-                                        If CalibrationData.ActiveWindowProvider.GetCurrentPageName() <> ItemControllers(currentActivePageNO).PageName And ItemControllers(currentActivePageNO).PageName <> "" Then
-                                            AppContext.AppContext.MainForm.PagesTabStrip.SelectedTab = AppContext.AppContext.MainForm.PagesTabStrip.GetItem(ItemControllers(currentActivePageNO).PageName)
+                                        If CalibrationData.ActiveWindowProvider.GetCurrentPageName() <> ItemControllers(currentActivePageNO).PageKey And ItemControllers(currentActivePageNO).PageKey <> "" Then
+                                            AppContext.AppContext.MainForm.PagesTabStrip.SelectedTab = AppContext.AppContext.MainForm.PagesTabStrip.GetItem(ItemControllers(currentActivePageNO).PageKey)
                                         End If
 
                                         ActivateWindowByIndex = True

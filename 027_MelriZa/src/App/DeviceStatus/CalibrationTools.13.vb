@@ -391,7 +391,7 @@ Partial Friend Module CalibrationTools
     Public Sub UpdateCalibrationPassage(ByVal CalibrazioneInDownload As Boolean, ByVal CtrlWinTmp As TalvaLor.CtrlWinClass, ByVal windowindex As Short)
 
         Dim inrescache As Boolean
-        Dim TipologiaCalibrazione As Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(CtrlWinTmp.windowindex).GetPotentiometerControl(CtrlWinTmp.MyKeyInCollection, inrescache)
+        Dim TipologiaCalibrazione As Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(CtrlWinTmp.windowindex).FindPotentiometer(CtrlWinTmp.MyKeyInCollection, inrescache)
         Dim PassedPassaggioDatiEditazioneCalibrazione As CalneZa.EvneZa.PassaggioDatiEditazioneCalibrazione
         PassedPassaggioDatiEditazioneCalibrazione = Nothing
 

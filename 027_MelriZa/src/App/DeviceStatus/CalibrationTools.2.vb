@@ -1775,7 +1775,7 @@ Partial Module CalibrationTools
                         ' control is fetched from the window, and calibration is loaded when the
                         ' control has a calibration password and a valid calibration type. The
                         ' knob is then bound to its channel.
-                        potControl = MelriZaCommonModule.ItemControllers(cachedCtrl.windowindex).GetPotentiometerControl(cachedCtrl.MyKeyInCollection, isLocked)
+                        potControl = MelriZaCommonModule.ItemControllers(cachedCtrl.windowindex).FindPotentiometer(cachedCtrl.MyKeyInCollection, isLocked)
 
                         If MelriZaCommonModule.FormStates(winIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, cachedCtrl.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
                             CalibrationTableTools.ResolveStoreDescriptor(winIndex, MelriZaCommonModule.FormStates(winIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cachedCtrl)
@@ -1887,7 +1887,7 @@ Partial Module CalibrationTools
         If System.IO.Path.GetExtension(dbPath).ToUpper = ".WDB" Then
             efiDb.EFIDtbSave()
         End If
-        Select Case MelriZaCommonModule.ItemControllers(winIndex).GetLoadStatus()
+        Select Case MelriZaCommonModule.ItemControllers(winIndex).ResolveKind()
             Case LoadStatus.NotLoaded, LoadStatus.Loading
                 MelriZaCommonModule.ItemControllers(winIndex).UpdateLayout(False, False)
         End Select

@@ -175,7 +175,7 @@ Partial Module CalibrationTools
                 ' For parentless windows, the tab title passed in is replaced by the one
                 ' EnsureHiddenTab returns.
                 If Not visibleParent Then barradima = MainWindowModule.EnsureHiddenTab()
-                ItemControllers(indice).TitoloTabProcessPage = barradima
+                ItemControllers(indice).PageKey = barradima
             Else
                 ScreenContents(indice) = New ScreenContent(indice) With {.Visible = False, .Text = NormalizeDevicePath(testoformattivo)}
                 Dim nuovaFinestra As New FinestraObj(ScreenContents(indice), ScreenContents(indice), indice)
@@ -184,7 +184,7 @@ Partial Module CalibrationTools
                 nuovaFinestra.SetChildWidth(lungh)
                 nuovaFinestra.SetChildHeight(altezz)
                 nuovaFinestra.WindowIcon = icona
-                nuovaFinestra.TitoloTabProcessPage = barradima
+                nuovaFinestra.PageKey = barradima
                 ' A fresh GUID gives each docked window a title no other window shares.
                 nuovaFinestra.Title = CType(System.Guid.NewGuid.ToString, Char())
                 ItemControllers(indice) = nuovaFinestra

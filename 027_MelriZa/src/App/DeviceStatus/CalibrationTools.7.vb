@@ -59,10 +59,10 @@ Partial Module CalibrationTools
             ' window keeps the last stored position and size. Pixels are converted to twips: at 96
             ' DPI there are 15 twips per pixel, so a Top of 100 px is stored as "1500".
             If MelriZaCommonModule.ItemControllers(windowIndex).IsWindowStateNormal() Then
-                d_lm.EFIDtbTableRecordSet("Top") = CStr(MelriZaCommonModule.ItemControllers(windowIndex).GetTop() * AppContext.AppContext.ScaleY)
-                d_lm.EFIDtbTableRecordSet("Left") = CStr(MelriZaCommonModule.ItemControllers(windowIndex).GetLeft() * AppContext.AppContext.ScaleX)
-                d_lm.EFIDtbTableRecordSet("Width") = CStr(MelriZaCommonModule.ItemControllers(windowIndex).GetWidth() * AppContext.AppContext.ScaleX)
-                d_lm.EFIDtbTableRecordSet("Height") = CStr(MelriZaCommonModule.ItemControllers(windowIndex).GetHeight() * AppContext.AppContext.ScaleY)
+                d_lm.EFIDtbTableRecordSet("Top") = CStr(MelriZaCommonModule.ItemControllers(windowIndex).GetChildTop() * AppContext.AppContext.ScaleY)
+                d_lm.EFIDtbTableRecordSet("Left") = CStr(MelriZaCommonModule.ItemControllers(windowIndex).GetChildLeft() * AppContext.AppContext.ScaleX)
+                d_lm.EFIDtbTableRecordSet("Width") = CStr(MelriZaCommonModule.ItemControllers(windowIndex).GetChildWidth() * AppContext.AppContext.ScaleX)
+                d_lm.EFIDtbTableRecordSet("Height") = CStr(MelriZaCommonModule.ItemControllers(windowIndex).GetChildHeight() * AppContext.AppContext.ScaleY)
             End If
 
             ' WinState is always stored as 0, whatever the current state is. EctDtbVersion is

@@ -113,10 +113,10 @@ Partial Module CalibrationTools
 
         Dim l_MainDataRow As DataRow
         l_MainDataRow = dadaDS.Tables("Main").NewRow
-        l_MainDataRow("Top") = CStr(ItemControllers(i_QueueindexInt).dell_p_Top())
-        l_MainDataRow("Left") = CStr(ItemControllers(i_QueueindexInt).delr_p_Left())
-        l_MainDataRow("Width") = CStr(ItemControllers(i_QueueindexInt).dell_p_Width())
-        l_MainDataRow("Height") = CStr(ItemControllers(i_QueueindexInt).Dell_p_Height())
+        l_MainDataRow("Top") = CStr(ItemControllers(i_QueueindexInt).GetChildTop())
+        l_MainDataRow("Left") = CStr(ItemControllers(i_QueueindexInt).GetChildLeft())
+        l_MainDataRow("Width") = CStr(ItemControllers(i_QueueindexInt).GetChildWidth())
+        l_MainDataRow("Height") = CStr(ItemControllers(i_QueueindexInt).GetChildHeight())
         l_MainDataRow("Loggable") = FormStates(i_QueueindexInt).LogEnable
         l_MainDataRow("WindowState") = FileAttribute.Normal
         Select Case FormStates(i_QueueindexInt).Sottomodalita_comunicazione
