@@ -710,7 +710,7 @@ Module WorkspaceModule
 
                                         ' The modified flag is reset, so the page is not offered
                                         ' for saving when it is next repositioned.
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetModified(False) 'lo stato di modificato va resettato in modo che al
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).Modified = False 'lo stato di modificato va resettato in modo che al
                                         'successivo posizionamento non venga proposto il salvataggio di una pagina modificata
                                     End If
                                 Else
@@ -769,7 +769,7 @@ Module WorkspaceModule
 
                                         MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).PageKey = ""
 
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetModified(False) 'lo stato di modificato va resettato in modo che al
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).Modified = False 'lo stato di modificato va resettato in modo che al
                                         'successivo posizionamento non venga proposto il salvataggio di una pagina modificata
                                     End If
                                 Else
@@ -1085,7 +1085,7 @@ Module WorkspaceModule
                                         ' Imported windows keep the modified state of their data,
                                         ' while windows restored into the fixed area are always
                                         ' reset to unmodified.
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetModified(MelriZaCommonModule.FormStates(tempDisplayBaseIndex).StatoDatiModificati)
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).Modified = MelriZaCommonModule.FormStates(tempDisplayBaseIndex).StatoDatiModificati
                                     End If
 
                                 Else
@@ -1153,7 +1153,7 @@ Module WorkspaceModule
 
                                         MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).PageKey = MainWindowModule.GetHiddenTabName()
 
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetModified(MelriZaCommonModule.FormStates(tempDisplayBaseIndex).StatoDatiModificati)
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).Modified = MelriZaCommonModule.FormStates(tempDisplayBaseIndex).StatoDatiModificati
                                     End If
 
                                 Else
@@ -1225,7 +1225,7 @@ Module WorkspaceModule
                                         MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetChildHeight(CInt(dr("Bottom")) - CInt(dr("Top")))
 
                                         MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).PageKey = MainWindowModule.MainTabStrip.Tabs(PageIndex).Name
-                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).SetModified(MelriZaCommonModule.FormStates(tempDisplayBaseIndex).StatoDatiModificati)
+                                        MelriZaCommonModule.ItemControllers(tempDisplayBaseIndex).Modified = MelriZaCommonModule.FormStates(tempDisplayBaseIndex).StatoDatiModificati
                                     End If
                                 Else
 

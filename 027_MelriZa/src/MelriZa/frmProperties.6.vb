@@ -182,7 +182,7 @@ Partial Public Class frmProperties
                     ' element after its devices were updated.
                     MelriZaCommonModule.ItemControllers(finestra).ApplyDeviceChanges(True, MyCwc, -1, False, True, False)
                     MelriZaCommonModule.ItemControllers(finestra).PushRedoState(MyCwc)
-                    MelriZaCommonModule.ItemControllers(finestra).Modified(True)
+                    MelriZaCommonModule.ItemControllers(finestra).Modified = True
 
                     ' Set when at least one selected element was processed, so the selection is
                     ' refreshed once after the loop instead of per element.

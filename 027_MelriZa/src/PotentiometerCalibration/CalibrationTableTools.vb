@@ -2965,14 +2965,14 @@ Done:
                             messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 37, messageArgs)
 
                             control.StoreDescriptorName = CType(typeRows(0).Item("ID"), String)
-                            MelriZaCommonModule.ItemControllers(windowIndex).Modified(True)
+                            MelriZaCommonModule.ItemControllers(windowIndex).Modified = True
                         Else
                             Dim messageArgs As String() = {control.StoreDescriptorName.Trim, control.CustomTitle.Trim & " (" & control.CustomDescription.Trim & ")"}
                             Dim messageResult As MsgBoxResult
                             messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 38, messageArgs)
 
                             control.StoreDescriptorName = ""
-                            MelriZaCommonModule.ItemControllers(windowIndex).Modified(True)
+                            MelriZaCommonModule.ItemControllers(windowIndex).Modified = True
 
                         End If
                     End If

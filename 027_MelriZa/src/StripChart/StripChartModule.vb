@@ -268,7 +268,7 @@ Namespace StripChart
 
                     MelriZaCommonModule.FormStates(_windowIndex).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
 
-                    MelriZaCommonModule.ItemControllers(_windowIndex).Modified(True)
+                    MelriZaCommonModule.ItemControllers(_windowIndex).Modified = True
 
                 End If
 
@@ -676,7 +676,7 @@ Namespace StripChart
 
                     _stripChartActive = True
 
-                    MelriZaCommonModule.ItemControllers(_windowIndex).Modified(True)
+                    MelriZaCommonModule.ItemControllers(_windowIndex).Modified = True
 
                     AppContext.AppContext.fZmrxgv2bml = loggingEnabled
 
@@ -765,7 +765,7 @@ Namespace StripChart
                     ResetTimeWindow()
                     EnforceMinimumSize()
 
-                    MelriZaCommonModule.ItemControllers(_windowIndex).Modified(True)
+                    MelriZaCommonModule.ItemControllers(_windowIndex).Modified = True
 
                     AppContext.AppContext.fZmrxgv2bml = loggingEnabled
 
@@ -816,7 +816,7 @@ Namespace StripChart
                 ' Top and bottom legends wrap horizontally and side legends stack in columns;
                 ' CreateLegend makes the same choice when the legend is rebuilt.
                 _legend.Data.ExpandMode = LegendExpandMode.HorzWrap
-                MelriZaCommonModule.ItemControllers(_windowIndex).Modified(True)
+                MelriZaCommonModule.ItemControllers(_windowIndex).Modified = True
 
                 ' The chart padding must move with the legend to its new side, or the plot would
                 ' lie under it.
@@ -837,7 +837,7 @@ Namespace StripChart
                 MelriZaCommonModule.FormStates(_windowIndex).ChartLegendDockMode = PanelDockMode.Right
                 _legend.DockMode = CType(MelriZaCommonModule.FormStates(_windowIndex).ChartLegendDockMode, PanelDockMode)
                 _legend.Data.ExpandMode = LegendExpandMode.ColsOnly
-                MelriZaCommonModule.ItemControllers(_windowIndex).Modified(True)
+                MelriZaCommonModule.ItemControllers(_windowIndex).Modified = True
 
                 UpdateLegendPadding()
 
@@ -856,7 +856,7 @@ Namespace StripChart
                 MelriZaCommonModule.FormStates(_windowIndex).ChartLegendDockMode = PanelDockMode.Bottom
                 _legend.DockMode = CType(MelriZaCommonModule.FormStates(_windowIndex).ChartLegendDockMode, PanelDockMode)
                 _legend.Data.ExpandMode = LegendExpandMode.HorzWrap
-                MelriZaCommonModule.ItemControllers(_windowIndex).Modified(True)
+                MelriZaCommonModule.ItemControllers(_windowIndex).Modified = True
 
                 UpdateLegendPadding()
 
@@ -875,7 +875,7 @@ Namespace StripChart
                 MelriZaCommonModule.FormStates(_windowIndex).ChartLegendDockMode = PanelDockMode.Left
                 _legend.DockMode = CType(MelriZaCommonModule.FormStates(_windowIndex).ChartLegendDockMode, PanelDockMode)
                 _legend.Data.ExpandMode = LegendExpandMode.ColsOnly
-                MelriZaCommonModule.ItemControllers(_windowIndex).Modified(True)
+                MelriZaCommonModule.ItemControllers(_windowIndex).Modified = True
 
                 UpdateLegendPadding()
 
@@ -982,7 +982,7 @@ Namespace StripChart
                 ' In strip chart mode this leaves it. From plain display mode the two False values
                 ' reach EnterDisplayMode as showMessages and Multi.
                 RefreshModeDisplay(False, False)
-                MelriZaCommonModule.ItemControllers(_windowIndex).Modified(True)
+                MelriZaCommonModule.ItemControllers(_windowIndex).Modified = True
 
             End Sub
 
@@ -2175,7 +2175,7 @@ Namespace StripChart
 
                 End Select
 
-                MelriZaCommonModule.ItemControllers(_windowIndex).Modified(True)
+                MelriZaCommonModule.ItemControllers(_windowIndex).Modified = True
 
             End Sub
 

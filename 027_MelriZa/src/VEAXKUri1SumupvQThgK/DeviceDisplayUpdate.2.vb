@@ -153,7 +153,7 @@ Namespace VEAXKUri1SumupvQThgK
                     If e.Fonte.Size > 0 And e.Fonte.Name <> "" Then
                     Else
                         e.Fonte = New Font(MelriZaCommonModule.FontControlliVirtuali.Name, MelriZaCommonModule.FontControlliVirtuali.Size)
-                        Modified(True)
+                        Modified = True
                     End If
 
                     ApplyControlFont(e)

@@ -266,12 +266,12 @@ Partial Friend Class DisplayController
     Public Sub EnableLogging()
         ' Marks the screen as modified so the logging choice is counted as a change.
         FormStates(FormIndex).LogEnable = True
-        Modified(True)
+        Modified = True
     End Sub
 
     Public Sub DisableLogging()
         FormStates(FormIndex).LogEnable = False
-        Modified(True)
+        Modified = True
     End Sub
 
    
@@ -351,7 +351,7 @@ Partial Friend Class DisplayController
                 ' the interval and the type change, HandleEmptyControl runs twice.
                 If c.MinimumSamplingIntervalInSeconds <> si Then
                     c.MinimumSamplingIntervalInSeconds = si
-                    Modified(True)
+                    Modified = True
                     HandleEmptyControl(c)
                 End If
                 If c.SamplingType <> st Then
@@ -359,7 +359,7 @@ Partial Friend Class DisplayController
                     ' only the interval changes.
                     c.SamplingType = st
                     c.SettaLetturaContinua()
-                    Modified(True)
+                    Modified = True
                     HandleEmptyControl(c)
                 End If
             End If

@@ -100,7 +100,7 @@ Partial Friend Class DisplayController
 			ElseIf categoryCount = 1 Then
 				MelriZaCommonModule.FormStates(FormIndex).Base.Descriptor = CStr(categoryRows(0).Item("ID"))
 				typeRows = calibrationData.Tables("CalibrationTypes").Select("ID = '" & MelriZaCommonModule.FormStates(FormIndex).Base.Descriptor & "'")
-				Modified(True)
+				Modified = True
 			ElseIf categoryCount > 1 Then
 				Select Case MelriZaCommonModule.FormStates(FormIndex).Base.DescriptorCategory
 					Case CategorieCalibrazione.LookUp1D
@@ -114,7 +114,7 @@ Partial Friend Class DisplayController
 				If SelectCalibrationType(MelriZaCommonModule.FormStates(FormIndex).Base.DescriptorCategory, MelriZaCommonModule.FormStates(FormIndex).Base.Calibration1BasedIndex, extension, "", selectedType, calibrationData, FormIndex, ctrl.VarAddressAndSize.VarSource.FactoryName, "") = Windows.Forms.DialogResult.OK Then
 					MelriZaCommonModule.FormStates(FormIndex).Base.Descriptor = selectedType
 					typeRows = calibrationData.Tables("CalibrationTypes").Select("ID = '" & MelriZaCommonModule.FormStates(FormIndex).Base.Descriptor & "'")
-					Modified(True)
+					Modified = True
 				End If
 			End If
 		End If

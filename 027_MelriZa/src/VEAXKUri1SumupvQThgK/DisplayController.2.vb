@@ -69,7 +69,7 @@ Partial Friend Class DisplayController
                         Next
                     Next
                     RefreshSelection(3, False)
-                    MelriZaCommonModule.ItemControllers(CalibrationTools.Offset).Modified(True)
+                    MelriZaCommonModule.ItemControllers(CalibrationTools.Offset).Modified = True
                     CalibrationTools.ActivateWindowByIndex(FormIndex)
                 End If
             ' A copy leaves the source items in place but deselects them.

@@ -302,7 +302,7 @@ RestoreUpdater:
             ' This runs even when nothing was selected, so the form is still marked modified.
             Me.PendingItems.Clear()
             Me.RefreshSelection(3, False)
-            Me.Modified(True)
+            Modified = True
         End Sub
         Private Sub ArrangeControls()
 
@@ -457,7 +457,7 @@ RestoreUpdater:
 
             Me.PendingItems.Clear()
             Me.RefreshSelection(3, False)
-            Me.Modified(True)
+            Modified = True
 
             ' The temporary values are cleared again so they do not carry into the next run.
             ResetAlignmentValues()

@@ -223,7 +223,7 @@ Partial Friend Class DisplayController
             App.DeviceStatus.CalibrationTools.UpdateLearnCheckbox()
             App.DeviceStatus.CalibrationTools.UpdateSamplingCheckbox()
             App.DeviceStatus.CalibrationTools.UpdateEngineCheckbox()
-            Modified(True)
+            Modified = True
             If MelriZaCommonModule.FormStates(FormIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
                 Dim posY As Integer = 0
                 Dim column As Integer = 0

@@ -460,7 +460,7 @@ Partial Friend Class DisplayController
         CalibrationTools.UpdateCommunicationEnabled(Index)
         KnobController.HandleKnobLinkState()
         AggiornaCategorie()
-        Modified(True)
+        Modified = True
         CalibrationTools.RefreshUpdatableState()
         ' The layout is refreshed only when ResolveKind reports None.
         If ResolveKind() = CalibrationTools.LoadStatus.None Then RefreshLayout(False, False)

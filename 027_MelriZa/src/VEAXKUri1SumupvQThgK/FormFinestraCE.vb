@@ -436,7 +436,7 @@ Partial Friend Class DisplayController
                 _backgroundImage.Dispose()
             End If
 
-            Modified(False)
+            Modified = False
 
 
             FormStates(FormIndex).ultimo_dtb_aperto = ""

@@ -102,7 +102,7 @@ Partial Friend Class DisplayController
             End If
             KnobController.HandleKnobLinkState()
             CalibrationTools.RefreshUpdatableState()
-            Modified(True)
+            Modified = True
             If ResolveKind() <> 0 Then
                 RefreshLayout(False, False)
                 RefreshSelection(3, False)
@@ -202,7 +202,7 @@ Partial Friend Class DisplayController
         CalibrationTools.UpdateCommunicationEnabled(FormIndex)
         KnobController.HandleKnobLinkState()
         UpdateStatusItems()
-        Modified(True)
+        Modified = True
         ' Pending items are cleared before the selection is redrawn.
         Me.PendingItems.Clear()
         RefreshSelection(3, False)
@@ -237,7 +237,7 @@ Partial Friend Class DisplayController
         CalibrationTools.UpdateCommunicationEnabled(FormIndex)
         KnobController.HandleKnobLinkState()
         UpdateStatusItems()
-        Modified(True)
+        Modified = True
         Me.PendingItems.Clear()
         RefreshSelection(3, False)
         If UpdateOutsideControls(True, False) Then
@@ -370,7 +370,7 @@ Partial Friend Class DisplayController
         CalibrationTools.UpdateCommunicationEnabled(FormIndex)
         KnobController.HandleKnobLinkState()
         UpdateStatusItems()
-        Modified(True)
+        Modified = True
         Me.PendingItems.Clear()
         RefreshSelection(3, False)
         If UpdateOutsideControls(True, False) Then

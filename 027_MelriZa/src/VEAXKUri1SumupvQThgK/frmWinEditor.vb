@@ -364,7 +364,7 @@ Partial Friend Class DisplayController
             CalibrationTools.UpdateCommunicationEnabled(FormIndex)
             KnobController.HandleKnobLinkState()
             UpdateStatusItems()
-            Modified(True)
+            Modified = True
             If AlignSelected Then
                 'reset old multiple selection
                 PendingItems.Clear()
@@ -583,7 +583,7 @@ Partial Friend Class DisplayController
 
         Next
 
-        Modified(True)
+        Modified = True
 
         If undorefresh Then
             DeselectAll()

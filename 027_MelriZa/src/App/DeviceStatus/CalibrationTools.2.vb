@@ -1897,7 +1897,7 @@ Partial Module CalibrationTools
         AppContext.AppContext.MainForm.pazienza.Visible = False
 
         MelriZaCommonModule.ItemControllers(winIndex).UpdateToolbar(False, True)
-        MelriZaCommonModule.ItemControllers(winIndex).SetModified(MelriZaCommonModule.FormStates(winIndex).StatoDatiModificati)
+        MelriZaCommonModule.ItemControllers(winIndex).Modified = MelriZaCommonModule.FormStates(winIndex).StatoDatiModificati
         ' This flag is set only at the very end, and failure paths never set it.
         MelriZaCommonModule.FormStates(winIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = True
 
