@@ -177,16 +177,16 @@ Module MainWindowModule
         Dim maxindarray As Integer = UBound(MelriZaCommonModule.FormStates)
         For indiceForm = 0 To maxindarray
             If MelriZaCommonModule.FormStates(indiceForm).Loaded Then
-                If MelriZaCommonModule.ItemControllers(indiceForm).WinEditorForm.Controls.Count > 0 Then
-                    If CType(CType(MelriZaCommonModule.ItemControllers(indiceForm).WinEditorForm.Controls.Item("info"), StatusStrip).Items("stackedcontrolsimage"), System.Windows.Forms.ToolStripItem).Visible <> MelriZaCommonModule.FormStates(indiceForm).SomeControlsAreStacked Then
-                        CType(CType(MelriZaCommonModule.ItemControllers(indiceForm).WinEditorForm.Controls.Item("info"), StatusStrip).Items("stackedcontrolsimage"), System.Windows.Forms.ToolStripItem).Visible = MelriZaCommonModule.FormStates(indiceForm).SomeControlsAreStacked
-                        CType(MelriZaCommonModule.ItemControllers(indiceForm).WinEditorForm.Controls.Item("info"), StatusStrip).Refresh()
-                        MelriZaCommonModule.ItemControllers(indiceForm).WinEditorForm.Refresh()
+                If MelriZaCommonModule.ItemControllers(indiceForm).ContentPanel.Controls.Count > 0 Then
+                    If CType(CType(MelriZaCommonModule.ItemControllers(indiceForm).ContentPanel.Controls.Item("info"), StatusStrip).Items("stackedcontrolsimage"), System.Windows.Forms.ToolStripItem).Visible <> MelriZaCommonModule.FormStates(indiceForm).SomeControlsAreStacked Then
+                        CType(CType(MelriZaCommonModule.ItemControllers(indiceForm).ContentPanel.Controls.Item("info"), StatusStrip).Items("stackedcontrolsimage"), System.Windows.Forms.ToolStripItem).Visible = MelriZaCommonModule.FormStates(indiceForm).SomeControlsAreStacked
+                        CType(MelriZaCommonModule.ItemControllers(indiceForm).ContentPanel.Controls.Item("info"), StatusStrip).Refresh()
+                        MelriZaCommonModule.ItemControllers(indiceForm).ContentPanel.Refresh()
                     End If
-                    If CType(CType(MelriZaCommonModule.ItemControllers(indiceForm).WinEditorForm.Controls.Item("info"), StatusStrip).Items("outsidecontrolsimage"), System.Windows.Forms.ToolStripItem).Visible <> MelriZaCommonModule.FormStates(indiceForm).SomeControlsAreOutside Then
-                        CType(CType(MelriZaCommonModule.ItemControllers(indiceForm).WinEditorForm.Controls.Item("info"), StatusStrip).Items("outsidecontrolsimage"), System.Windows.Forms.ToolStripItem).Visible = MelriZaCommonModule.FormStates(indiceForm).SomeControlsAreOutside
-                        CType(MelriZaCommonModule.ItemControllers(indiceForm).WinEditorForm.Controls.Item("info"), StatusStrip).Refresh()
-                        MelriZaCommonModule.ItemControllers(indiceForm).WinEditorForm.Refresh()
+                    If CType(CType(MelriZaCommonModule.ItemControllers(indiceForm).ContentPanel.Controls.Item("info"), StatusStrip).Items("outsidecontrolsimage"), System.Windows.Forms.ToolStripItem).Visible <> MelriZaCommonModule.FormStates(indiceForm).SomeControlsAreOutside Then
+                        CType(CType(MelriZaCommonModule.ItemControllers(indiceForm).ContentPanel.Controls.Item("info"), StatusStrip).Items("outsidecontrolsimage"), System.Windows.Forms.ToolStripItem).Visible = MelriZaCommonModule.FormStates(indiceForm).SomeControlsAreOutside
+                        CType(MelriZaCommonModule.ItemControllers(indiceForm).ContentPanel.Controls.Item("info"), StatusStrip).Refresh()
+                        MelriZaCommonModule.ItemControllers(indiceForm).ContentPanel.Refresh()
                     End If
                 End If
             End If
@@ -655,7 +655,7 @@ Module MainWindowModule
         If winIndSelectedItem > -1 Then
             If KnobController.IsCommunicating Then
                 'TEST DI USCITA POTENZIOMETRO SELEZIONATO
-                If MelriZaCommonModule.ItemControllers(winIndSelectedItem).WinEditorForm.ActiveControl Is Nothing Then
+                If MelriZaCommonModule.ItemControllers(winIndSelectedItem).ContentPanel.ActiveControl Is Nothing Then
                     For Each _
                         cwc As CtrlWinClass In _
                         MelriZaCommonModule.ControlCache(winIndSelectedItem).Values
@@ -675,7 +675,7 @@ Module MainWindowModule
                 ' index.
                 If MelriZaCommonModule.ItemControllers.Length > winIndSelectedItem Then
                     If MelriZaCommonModule.ItemControllers(winIndSelectedItem).HasEditingControl() = True Then
-                        If MelriZaCommonModule.ItemControllers(winIndSelectedItem).WinEditorForm.ActiveControl Is Nothing Then
+                        If MelriZaCommonModule.ItemControllers(winIndSelectedItem).ContentPanel.ActiveControl Is Nothing Then
                             Dim f_pot_0 As CtrlWinClass
                             For Each writerEntry As KeyValuePair(Of String, ValueWriterClass) In _
                             MelriZaCommonModule.ItemControllers(winIndSelectedItem).ValueWriters
