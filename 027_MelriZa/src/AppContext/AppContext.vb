@@ -73,5 +73,7 @@ Module AppContext
     Public Q8pic4HomeDevice As Boolean
     ''' <summary>The alarm on the ECU's channels (frmAlarm, the toolbar's alarm button).</summary>
     Public AlarmManager As New MelriZa.AlarmManager()
+    ''' <summary>The properties window of the control being edited (FormController opens it).</summary>
+    Public PropertyController As MelriZa.frmProperties
 End Module
 End Namespace
