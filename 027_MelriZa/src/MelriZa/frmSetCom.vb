@@ -18,7 +18,7 @@ Public Class frmSetCom
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub frmSetCom_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Carico_lingua_form(formUI.UIlang, AppData.LinguaPRINCIPALESTRINGHE, Me, Me.Name, True)
+        Carico_lingua_form(formUI.UIlang, MelriZaCommonModule.OperatorName, Me, Me.Name, True)
         ListaCOM_AMC.Items.Clear()
         ListaCOM_ASAP.Items.Clear()
         ListaCOM_AMC.Items.Add(" -")
@@ -87,7 +87,7 @@ Public Class frmSetCom
         ' This public routine tests Enabled itself, so calling it while the form is loading writes
         ' nothing.
         If Not Me.Enabled Then Exit Sub
-        AppData.AsapComPort = index
+        MelriZaCommonModule.AsapComPort = index
         Verifica_abilitazioni_porte_seriali()
     End Sub
 
@@ -98,7 +98,7 @@ Public Class frmSetCom
     ''' <remarks></remarks>
     Public Sub Gestione_frmSetCom_CHANGE_BAUD_ASAP(ByVal index As Integer)
         If Not Me.Enabled Then Exit Sub
-        AppData.AsapBaudRate = index
+        MelriZaCommonModule.AsapBaudRate = index
     End Sub
 
     ''' <summary>
@@ -108,7 +108,7 @@ Public Class frmSetCom
     ''' <remarks></remarks>
     Public Sub Gestione_frmSetCom_CHANGE_COM(ByVal index As Integer)
         If Not Me.Enabled Then Exit Sub
-        AppData.ComPort = index
+        MelriZaCommonModule.ComPort = index
         Verifica_abilitazioni_porte_seriali()
     End Sub
 
@@ -119,7 +119,7 @@ Public Class frmSetCom
     ''' <remarks></remarks>
     Public Sub Gestione_frmSetCom_CHANGE_BAUD(ByVal index As Integer)
         If Not Me.Enabled Then Exit Sub
-        AppData.BaudRate = index
+        MelriZaCommonModule.BaudRate = index
     End Sub
 
     ''' <summary>
@@ -130,14 +130,14 @@ Public Class frmSetCom
         '------------------------------------------
         Dim prevval As Double
         '------------------------------------------
-        AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("SerialPortAddress", New JalroTec(AppData.ComPort.ToString))
+        AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("SerialPortAddress", New JalroTec(MelriZaCommonModule.ComPort.ToString))
         ' The port and baud indexes already sit in AppData from the change handlers. Here all four
         ' are stored as the general settings that the cancel path reads back.
-        AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("SerialPortBaudRate", New JalroTec(AppData.BaudRate.ToString))
-        AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("ASAPSerialPortAddress", New JalroTec(AppData.AsapComPort.ToString))
-        AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("ASAPSerialPortBaudRate", New JalroTec(AppData.AsapBaudRate.ToString))
-        AppData.LearnEnabled = BoolToInt01(learnEnable.Checked)
-        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "Learn", "Enabled", AppData.LearnEnabled, False, False)
+        AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("SerialPortBaudRate", New JalroTec(MelriZaCommonModule.BaudRate.ToString))
+        AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("ASAPSerialPortAddress", New JalroTec(MelriZaCommonModule.AsapComPort.ToString))
+        AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("ASAPSerialPortBaudRate", New JalroTec(MelriZaCommonModule.AsapBaudRate.ToString))
+        MelriZaCommonModule.LearnEnabled = BoolToInt01(learnEnable.Checked)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "Learn", "Enabled", MelriZaCommonModule.LearnEnabled, False, False)
         RuntimeOptions.LOG_SAVE_CUSTOM = CustomLogSaveCheck.Checked
         RuntimeOptions.CancellaChannelsTagNotInRecording = RemoveDuplicateChannelsFromRecordingCheck.Checked
         If RuntimeOptions.LOG_SAVE_CUSTOM Then
@@ -155,53 +155,53 @@ Public Class frmSetCom
 
         MelriZaCommonModule.DisplayPreviewEnable = BoolToInt01(DisplayPreviewEnable.Checked)
         AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DisplayPreviewImage", "Enabled", MelriZaCommonModule.DisplayPreviewEnable, False, False)
-        AppData.DockedTabsEnabled = BoolToInt01(ActivateDockedTabs.Checked)
-        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DockedTabs", "Enabled", AppData.DockedTabsEnabled, False, False)
+        MelriZaCommonModule.DockedTabsEnabled = BoolToInt01(ActivateDockedTabs.Checked)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DockedTabs", "Enabled", MelriZaCommonModule.DockedTabsEnabled, False, False)
         DockManager.RefreshDockedTabs()
         ' Settings inside an If block are saved, and their refresh routines called, only when the
         ' value differs from AppData. The options outside such blocks are saved on every OK.
-        If AppData.EditorShowAllBP <> (BoolToInt01(showAllBpCheck.Checked)) Then
-            AppData.EditorShowAllBP = (BoolToInt01(showAllBpCheck.Checked))
-            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "EditorShowAllBP", "Enabled", AppData.EditorShowAllBP, False, False)
+        If MelriZaCommonModule.EditorShowAllBP <> (BoolToInt01(showAllBpCheck.Checked)) Then
+            MelriZaCommonModule.EditorShowAllBP = (BoolToInt01(showAllBpCheck.Checked))
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "EditorShowAllBP", "Enabled", MelriZaCommonModule.EditorShowAllBP, False, False)
             formUI.RefreshBreakpoints()
             EditorManager.RefreshShowAllBP()
         End If
 
-        If AppData.EditorDynamicEditPoint <> (BoolToInt01(IlPuntoDiModificaSegueIlPuntoDiLavoro.Checked)) Then
-            AppData.EditorDynamicEditPoint = (BoolToInt01(IlPuntoDiModificaSegueIlPuntoDiLavoro.Checked))
-            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "Editor_Dynamic_Edit_Point", "Enabled", AppData.EditorDynamicEditPoint, False, False)
+        If MelriZaCommonModule.EditorDynamicEditPoint <> (BoolToInt01(IlPuntoDiModificaSegueIlPuntoDiLavoro.Checked)) Then
+            MelriZaCommonModule.EditorDynamicEditPoint = (BoolToInt01(IlPuntoDiModificaSegueIlPuntoDiLavoro.Checked))
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "Editor_Dynamic_Edit_Point", "Enabled", MelriZaCommonModule.EditorDynamicEditPoint, False, False)
             EditorManager.RefreshDynamicEditPoint()
         End If
 
-        If AppData.ConfirmChangesOnline <> (BoolToInt01(F8online.Checked)) Then
-            AppData.ConfirmChangesOnline = (BoolToInt01(F8online.Checked))
-            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ConfirmCalibrationArrayChange_Online", "Enabled", AppData.ConfirmChangesOnline, False, False)
+        If MelriZaCommonModule.ConfirmChangesOnline <> (BoolToInt01(F8online.Checked)) Then
+            MelriZaCommonModule.ConfirmChangesOnline = (BoolToInt01(F8online.Checked))
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ConfirmCalibrationArrayChange_Online", "Enabled", MelriZaCommonModule.ConfirmChangesOnline, False, False)
             EditorManager.RefreshConfirmMode()
             formUI.UpdateCalibrationConfirmMode()
         End If
-        If AppData.ConfirmChangesOffline <> (BoolToInt01(F8offline.Checked)) Then
-            AppData.ConfirmChangesOffline = (BoolToInt01(F8offline.Checked))
-            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ConfirmCalibrationArrayChange_Offline", "Enabled", AppData.ConfirmChangesOffline, False, False)
+        If MelriZaCommonModule.ConfirmChangesOffline <> (BoolToInt01(F8offline.Checked)) Then
+            MelriZaCommonModule.ConfirmChangesOffline = (BoolToInt01(F8offline.Checked))
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ConfirmCalibrationArrayChange_Offline", "Enabled", MelriZaCommonModule.ConfirmChangesOffline, False, False)
             EditorManager.RefreshConfirmMode()
             formUI.UpdateCalibrationConfirmMode()
         End If
-        If AppData.ValueSliderEnabled <> (BoolToInt01(ValueSliderEnable.Checked)) Then
-            AppData.ValueSliderEnabled = (BoolToInt01(ValueSliderEnable.Checked))
-            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ValueSlider", "Enabled", AppData.ValueSliderEnabled, False, False)
+        If MelriZaCommonModule.ValueSliderEnabled <> (BoolToInt01(ValueSliderEnable.Checked)) Then
+            MelriZaCommonModule.ValueSliderEnabled = (BoolToInt01(ValueSliderEnable.Checked))
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ValueSlider", "Enabled", MelriZaCommonModule.ValueSliderEnabled, False, False)
         End If
-        If MaxModPerc.Value <> AppData.SliderValueMaxChangeStep Then
-            AppData.SliderValueMaxChangeStep = MaxModPerc.Value
-            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "SliderValueMaxChangeStep", "Value", AppData.SliderValueMaxChangeStep, False, False)
+        If MaxModPerc.Value <> MelriZaCommonModule.SliderValueMaxChangeStep Then
+            MelriZaCommonModule.SliderValueMaxChangeStep = MaxModPerc.Value
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "SliderValueMaxChangeStep", "Value", MelriZaCommonModule.SliderValueMaxChangeStep, False, False)
         End If
-        If AppData.ImmediateValueChanges <> (BoolToInt01(MOUSE_OR_SLIDER_DRIVEN_CHANGES_IN_THE_EDIT_BOX_ARE_IMMEDIATELY_APPLIED.Checked)) Then
-            AppData.ImmediateValueChanges = (BoolToInt01(MOUSE_OR_SLIDER_DRIVEN_CHANGES_IN_THE_EDIT_BOX_ARE_IMMEDIATELY_APPLIED.Checked))
-            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "MouseOrSliderDrivenChangesToAValueInTheEditBoxAreAppliedImmediately", "Enabled", AppData.ImmediateValueChanges, False, False)
+        If MelriZaCommonModule.ImmediateValueChanges <> (BoolToInt01(MOUSE_OR_SLIDER_DRIVEN_CHANGES_IN_THE_EDIT_BOX_ARE_IMMEDIATELY_APPLIED.Checked)) Then
+            MelriZaCommonModule.ImmediateValueChanges = (BoolToInt01(MOUSE_OR_SLIDER_DRIVEN_CHANGES_IN_THE_EDIT_BOX_ARE_IMMEDIATELY_APPLIED.Checked))
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "MouseOrSliderDrivenChangesToAValueInTheEditBoxAreAppliedImmediately", "Enabled", MelriZaCommonModule.ImmediateValueChanges, False, False)
         End If
 
-        AppData.QuickPropertyAccessEnabled = BoolToInt01(QuickPropertyAccess.Checked)
-        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "QuickPropertyAccess", "Enabled", AppData.QuickPropertyAccessEnabled, False, False)
-        AppData.DefaultDatabaseSynchronizationMode = BoolToInt01(DefaultDbAlignment.Checked)
-        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DefaultDatabaseSynchronizationMode", "Enabled", AppData.DefaultDatabaseSynchronizationMode, False, False)
+        MelriZaCommonModule.QuickPropertyAccessEnabled = BoolToInt01(QuickPropertyAccess.Checked)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "QuickPropertyAccess", "Enabled", MelriZaCommonModule.QuickPropertyAccessEnabled, False, False)
+        MelriZaCommonModule.DefaultDatabaseSynchronizationMode = BoolToInt01(DefaultDbAlignment.Checked)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DefaultDatabaseSynchronizationMode", "Enabled", MelriZaCommonModule.DefaultDatabaseSynchronizationMode, False, False)
         ' Val gives 0 for text that is not a number. Empty or invalid text therefore falls back to
         ' 150, as does anything above 500: "0" or "abc" saves 150, while "300" saves 300.
         prevval = Val(DisplayPreviewImageMaxSize.Text)
@@ -214,11 +214,11 @@ Public Class frmSetCom
 
         ' Str(150) is " 150", and Trim stores "150".
         AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DisplayPreviewImage", "MaxSize", Trim(Str(MelriZaCommonModule.DisplayPreviewImageMaxSize)), False, False)
-        AppData.DisablePotAfterStore = BoolToInt01(PotOffAfterStore.Checked)
-        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DisablePotAfterStore", "Enabled", AppData.DisablePotAfterStore, False, False)
+        MelriZaCommonModule.DisablePotAfterStore = BoolToInt01(PotOffAfterStore.Checked)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DisablePotAfterStore", "Enabled", MelriZaCommonModule.DisablePotAfterStore, False, False)
 
-        AppData.SerialPortsEnable = EnableSerialPorts.Checked
-        If AppData.SerialPortsEnable Then
+        MelriZaCommonModule.SerialPortsEnable = EnableSerialPorts.Checked
+        If MelriZaCommonModule.SerialPortsEnable Then
             AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("SerialPortsEnable", New JalroTec(Boolean.TrueString))
         Else
             AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("SerialPortsEnable", New JalroTec(Boolean.FalseString))
@@ -247,15 +247,15 @@ Public Class frmSetCom
 
         ' A new column count rebuilds, in every window, the controls that are CtrlAggiornabile
         ' with tipo 6. Other controls are left as they are.
-        If AppData.PotSideGridColumns <> PotSideGridColumnCount.Value Then
-            AppData.PotSideGridColumns = PotSideGridColumnCount.Value
-            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "Pot", "SideGridColumnCount", AppData.PotSideGridColumns, False, False)
+        If MelriZaCommonModule.PotSideGridColumns <> PotSideGridColumnCount.Value Then
+            MelriZaCommonModule.PotSideGridColumns = PotSideGridColumnCount.Value
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "Pot", "SideGridColumnCount", MelriZaCommonModule.PotSideGridColumns, False, False)
             'Rigeneriamo gli strumenti
-            For Each columns1 As Dictionary(Of Integer, TalvaLor.CtrlWinClass) In AppData.ControlsByWindow.Values
+            For Each columns1 As Dictionary(Of Integer, TalvaLor.CtrlWinClass) In MelriZaCommonModule.ControlCache.Values
                 For Each ee5 As TalvaLor.CtrlWinClass In columns1.Values
                     If ee5.CtrlAggiornabile = True Then
                         If ee5.tipo = 6 Then
-                            AppData.DisplayWindows(ee5.windowindex).Create_Dinamic_Control(True, ee5, -1, False, True, True)
+                            MelriZaCommonModule.ItemControllers(ee5.windowindex).Create_Dinamic_Control(True, ee5, -1, False, True, True)
                         End If
                     End If
                 Next
@@ -286,10 +286,10 @@ Public Class frmSetCom
         Integer.TryParse(AppContext.AppContext.RemoteDeviceManager.GetGeneralSetting("ASAPSerialPortAddress", "0").settingValue, asapexistcom)
         Integer.TryParse(AppContext.AppContext.RemoteDeviceManager.GetGeneralSetting("ASAPSerialPortBaudRate", "0").settingValue, asapexistbaud)
         'rollback dei radio button eventualmente utilizzati
-        AppData.ComPort = existcom
-        AppData.BaudRate = existbaud
-        AppData.AsapComPort = asapexistcom
-        AppData.AsapBaudRate = asapexistbaud
+        MelriZaCommonModule.ComPort = existcom
+        MelriZaCommonModule.BaudRate = existbaud
+        MelriZaCommonModule.AsapComPort = asapexistcom
+        MelriZaCommonModule.AsapBaudRate = asapexistbaud
         Me.Close()
     End Sub
 
@@ -308,64 +308,64 @@ Public Class frmSetCom
         ' recorded.
         Me.Enabled = False
 
-        formUI.FindSerialPortsAvaliables(AppData.SerialPortsAvailable)
+        formUI.FindSerialPortsAvaliables(MelriZaCommonModule.SerialPortsAvailable)
 
         ' Flags that are not 0 or 1 are reset to 0 before being shown, so a corrupt value loads
         ' unchecked and, for ExternalKnobsType, as serial. Values shown further down with "= 1"
         ' are not reset here, and anything but 1 shows unchecked.
-        If AppData.LearnEnabled <> 0 And AppData.LearnEnabled <> 1 Then AppData.LearnEnabled = 0
-        If AppData.AuxiliaryFlag <> 0 And AppData.AuxiliaryFlag <> 1 Then AppData.AuxiliaryFlag = 0
+        If MelriZaCommonModule.LearnEnabled <> 0 And MelriZaCommonModule.LearnEnabled <> 1 Then MelriZaCommonModule.LearnEnabled = 0
+        If MelriZaCommonModule.AuxiliaryFlag <> 0 And MelriZaCommonModule.AuxiliaryFlag <> 1 Then MelriZaCommonModule.AuxiliaryFlag = 0
         If MelriZaCommonModule.DisplayPreviewEnable <> 0 And MelriZaCommonModule.DisplayPreviewEnable <> 1 Then MelriZaCommonModule.DisplayPreviewEnable = 0
-        If AppData.DockedTabsEnabled <> 0 And AppData.DockedTabsEnabled <> 1 Then AppData.DockedTabsEnabled = 0
-        If AppData.DisablePotAfterStore <> 0 And AppData.DisablePotAfterStore <> 1 Then AppData.DisablePotAfterStore = 0
+        If MelriZaCommonModule.DockedTabsEnabled <> 0 And MelriZaCommonModule.DockedTabsEnabled <> 1 Then MelriZaCommonModule.DockedTabsEnabled = 0
+        If MelriZaCommonModule.DisablePotAfterStore <> 0 And MelriZaCommonModule.DisablePotAfterStore <> 1 Then MelriZaCommonModule.DisablePotAfterStore = 0
         If AppConfig.ExternalKnobsType <> 0 And AppConfig.ExternalKnobsType <> 1 Then AppConfig.ExternalKnobsType = 0
-        If AppData.EditorShowAllBP <> 0 And AppData.EditorShowAllBP <> 1 Then AppData.EditorShowAllBP = 0
+        If MelriZaCommonModule.EditorShowAllBP <> 0 And MelriZaCommonModule.EditorShowAllBP <> 1 Then MelriZaCommonModule.EditorShowAllBP = 0
 
-        PotSideGridColumnCount.Value = AppData.PotSideGridColumns
-        learnEnable.Checked = (AppData.LearnEnabled <> 0)
-        ActivateDockedTabs.Checked = (AppData.DockedTabsEnabled <> 0)
+        PotSideGridColumnCount.Value = MelriZaCommonModule.PotSideGridColumns
+        learnEnable.Checked = (MelriZaCommonModule.LearnEnabled <> 0)
+        ActivateDockedTabs.Checked = (MelriZaCommonModule.DockedTabsEnabled <> 0)
         ' The docked-tabs option can be changed only when EnableTab1000 returns 0.
         ActivateDockedTabs.Enabled = (MelriZaCommonModule.EnableTab1000() = 0)
         ActivateDockedTabs.Visible = True
         DisplayPreviewEnable.Checked = (MelriZaCommonModule.DisplayPreviewEnable <> 0)
         DisplayPreviewImageMaxSize.Text = Trim(Str(MelriZaCommonModule.DisplayPreviewImageMaxSize))
-        PotOffAfterStore.Checked = (AppData.DisablePotAfterStore <> 0)
-        EnableSerialPorts.Checked = AppData.SerialPortsEnable
+        PotOffAfterStore.Checked = (MelriZaCommonModule.DisablePotAfterStore <> 0)
+        EnableSerialPorts.Checked = MelriZaCommonModule.SerialPortsEnable
         serialcomtype.Checked = (AppConfig.ExternalKnobsType = 0)
         tcptype.Checked = (AppConfig.ExternalKnobsType = 1)
 
         TCPPORT.Text = CStr(AppConfig.ExternalKnobsPort)
-        showAllBpCheck.Checked = (AppData.EditorShowAllBP = 1)
-        F8offline.Checked = (AppData.ConfirmChangesOffline = 1)
-        F8online.Checked = (AppData.ConfirmChangesOnline = 1)
-        MOUSE_OR_SLIDER_DRIVEN_CHANGES_IN_THE_EDIT_BOX_ARE_IMMEDIATELY_APPLIED.Checked = (AppData.ImmediateValueChanges = 1)
-        ValueSliderEnable.Checked = (AppData.ValueSliderEnabled = 1)
+        showAllBpCheck.Checked = (MelriZaCommonModule.EditorShowAllBP = 1)
+        F8offline.Checked = (MelriZaCommonModule.ConfirmChangesOffline = 1)
+        F8online.Checked = (MelriZaCommonModule.ConfirmChangesOnline = 1)
+        MOUSE_OR_SLIDER_DRIVEN_CHANGES_IN_THE_EDIT_BOX_ARE_IMMEDIATELY_APPLIED.Checked = (MelriZaCommonModule.ImmediateValueChanges = 1)
+        ValueSliderEnable.Checked = (MelriZaCommonModule.ValueSliderEnabled = 1)
 
         ' The step is clamped to 1–100, the MinValue and MaxValue of MaxModPerc, before being
         ' assigned to it.
-        If AppData.SliderValueMaxChangeStep < 1 Then AppData.SliderValueMaxChangeStep = 1
-        If AppData.SliderValueMaxChangeStep > 100 Then AppData.SliderValueMaxChangeStep = 100
-        MaxModPerc.Value = AppData.SliderValueMaxChangeStep
+        If MelriZaCommonModule.SliderValueMaxChangeStep < 1 Then MelriZaCommonModule.SliderValueMaxChangeStep = 1
+        If MelriZaCommonModule.SliderValueMaxChangeStep > 100 Then MelriZaCommonModule.SliderValueMaxChangeStep = 100
+        MaxModPerc.Value = MelriZaCommonModule.SliderValueMaxChangeStep
         AsyncCheck.Checked = RuntimeOptions.ASYNC_ENA
         CustomLogSaveCheck.Checked = RuntimeOptions.LOG_SAVE_CUSTOM
         RemoveDuplicateChannelsFromRecordingCheck.Checked = RuntimeOptions.CancellaChannelsTagNotInRecording
-        QuickPropertyAccess.Checked = (AppData.QuickPropertyAccessEnabled = 1)
-        DefaultDbAlignment.Checked = (AppData.DefaultDatabaseSynchronizationMode = 1)
+        QuickPropertyAccess.Checked = (MelriZaCommonModule.QuickPropertyAccessEnabled = 1)
+        DefaultDbAlignment.Checked = (MelriZaCommonModule.DefaultDatabaseSynchronizationMode = 1)
 
-        ' AppData.ComPort holds the COM number minus one, and -1 means no port. For example, a
+        ' MelriZaCommonModule.ComPort holds the COM number minus one, and -1 means no port. For example, a
         ' stored 2 gives vall 3 and the item "COM3". The bound check keeps vall inside
         ' SerialPortsAvailable before it is indexed.
-        vall = AppData.ComPort + 1
-        If (vall > UBound(AppData.SerialPortsAvailable)) Then
+        vall = MelriZaCommonModule.ComPort + 1
+        If (vall > UBound(MelriZaCommonModule.SerialPortsAvailable)) Then
             ListaCOM_AMC.SelectedIndex = 0
-            AppData.ComPort = -1
+            MelriZaCommonModule.ComPort = -1
         Else
 
             ' A port not marked available is shown as the " -" entry at index 0, and the stored
             ' port is reset to -1. The same happens after the loop when no list item matches.
-            If AppData.SerialPortsAvailable(vall) = False Then
+            If MelriZaCommonModule.SerialPortsAvailable(vall) = False Then
                 ListaCOM_AMC.SelectedIndex = 0
-                AppData.ComPort = -1
+                MelriZaCommonModule.ComPort = -1
             Else
                 Dim ESITO_a9e8aa As Boolean
                 ESITO_a9e8aa = False
@@ -380,12 +380,12 @@ Public Class frmSetCom
                 Next
                 If ESITO_a9e8aa = False Then
                     ListaCOM_AMC.SelectedIndex = 0
-                    AppData.ComPort = -1
+                    MelriZaCommonModule.ComPort = -1
                 End If
             End If
         End If
 
-        Select Case AppData.BaudRate
+        Select Case MelriZaCommonModule.BaudRate
             Case 0
                 BaudRate_0.Checked = True
             Case 1
@@ -394,14 +394,14 @@ Public Class frmSetCom
 
         '--- seriali per asap ---
 
-        vall = AppData.AsapComPort + 1
-        If (vall > UBound(AppData.SerialPortsAvailable)) Then
+        vall = MelriZaCommonModule.AsapComPort + 1
+        If (vall > UBound(MelriZaCommonModule.SerialPortsAvailable)) Then
             ListaCOM_ASAP.SelectedIndex = 0
-            AppData.AsapComPort = -1
+            MelriZaCommonModule.AsapComPort = -1
         Else
-            If AppData.SerialPortsAvailable(vall) = False Then
+            If MelriZaCommonModule.SerialPortsAvailable(vall) = False Then
                 ListaCOM_ASAP.SelectedIndex = 0
-                AppData.AsapComPort = -1
+                MelriZaCommonModule.AsapComPort = -1
             Else
                 Dim ESITO1_a9e8aa As Boolean
                 ESITO1_a9e8aa = False
@@ -414,12 +414,12 @@ Public Class frmSetCom
                 Next
                 If ESITO1_a9e8aa = False Then
                     ListaCOM_ASAP.SelectedIndex = 0
-                    AppData.AsapComPort = -1
+                    MelriZaCommonModule.AsapComPort = -1
                 End If
             End If
         End If
 
-        Select Case AppData.AsapBaudRate
+        Select Case MelriZaCommonModule.AsapBaudRate
             Case 0
                 BaudRateASAP_0.Checked = True
             Case 1
@@ -437,7 +437,7 @@ Public Class frmSetCom
         Verifica_abilitazioni_porte_seriali()
         ' Enabling or disabling the serial controls runs after the selections are set, so disabled
         ' lists still show the stored port.
-        AbilitaDisabilitaSeriali(AppData.SerialPortsEnable)
+        AbilitaDisabilitaSeriali(MelriZaCommonModule.SerialPortsEnable)
         ' Re-enabling only after every control holds its loaded value is what lets the change
         ' handlers start recording user input.
         Me.Enabled = True
@@ -543,7 +543,7 @@ Public Class frmSetCom
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         ' Close and shutdown requests are polled every 500 ms. The cancel path is used so the port
         ' values changed in this dialog are put back before closing.
-        If (AppData.ClosingRequested = True Or AppData.ShutdownRequested = True) Then
+        If (MelriZaCommonModule.IsClosing = True Or MelriZaCommonModule.ShutdownRequested = True) Then
             Gestione_frmSetCom_CANCEL()
         End If
     End Sub

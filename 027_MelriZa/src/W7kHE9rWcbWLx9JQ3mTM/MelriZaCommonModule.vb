@@ -430,5 +430,28 @@ Partial Friend Module MelriZaCommonModule
     Public FontForeColor As Integer
     Public FontBackColor As Integer
 
+    ''' <summary>The settings of the options dialog (frmSetCom), kept in the device-database server's general settings; the flags are 0 or 1.</summary>
+    Public ComPort As Integer
+    Public BaudRate As Integer
+    Public AsapComPort As Integer
+    Public AsapBaudRate As Integer
+    Public SerialPortsEnable As Boolean
+    Public SerialPortsAvailable(255) As Boolean
+    Public SliderValueMaxChangeStep As Integer
+    Public PotSideGridColumns As Integer
+    Public EditorShowAllBP As Integer
+    Public EditorDynamicEditPoint As Integer
+    Public LearnEnabled As Integer
+    Public DockedTabsEnabled As Integer
+    Public DisablePotAfterStore As Integer
+    Public ConfirmChangesOnline As Integer
+    Public ConfirmChangesOffline As Integer
+    Public ValueSliderEnabled As Integer
+    Public ImmediateValueChanges As Integer
+    Public QuickPropertyAccessEnabled As Integer
+    Public DefaultDatabaseSynchronizationMode As Integer
+    Public AuxiliaryFlag As Integer
+    Public ShutdownRequested As Boolean
+
 End Module
 End Namespace

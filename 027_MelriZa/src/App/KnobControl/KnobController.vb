@@ -114,8 +114,8 @@ Module KnobController
                         End If
                     End If
 
-                    ' The baud rate chosen in frmSetCom (AppData.BaudRate): 1 selects 19200 baud, and any other value selects 9600.
-                    Select Case AppData.BaudRate
+                    ' The baud rate chosen in frmSetCom (MelriZaCommonModule.BaudRate): 1 selects 19200 baud, and any other value selects 9600.
+                    Select Case MelriZaCommonModule.BaudRate
                         Case 0
                             RicercaComm.BaudRate = 9600
                         Case 1
