@@ -153,7 +153,7 @@ Public Class LogClass
                 AlternativeIntervalLastTrueTime = dataCorrente
             Else
                 Dim alternative_diff As Double
-                alternative_diff = ApplicationState.LogService.TicksToMilliseconds(dataCorrente.Ticks) - ApplicationState.LogService.TicksToMilliseconds(AlternativeIntervalLastTrueTime.Ticks)
+                alternative_diff = LogService.TicksToMilliseconds(dataCorrente.Ticks) - LogService.TicksToMilliseconds(AlternativeIntervalLastTrueTime.Ticks)
                 ' Example: sAfter = 2, condition last true at 10.0 s, now 11.5 s: 1500 ms is
                 ' within 2000 ms, so the alternative interval is still used.
                 ' AlternativeIntervalLastTrueTime starts at Date.MinValue, so the normal interval
@@ -172,7 +172,7 @@ Public Class LogClass
         ' A one-shot manual row never triggers autosave or splitting. AutoSaveIntervalValue is in
         ' seconds; 0 or a non-numeric setting turns it off. Example: 60 saves every 60000 ms.
         If Not OneSingleRow And AutoSaveIntervalValue > 0 Then
-            If ApplicationState.LogService.TicksToMilliseconds(dataCorrente.Ticks) - ApplicationState.LogService.TicksToMilliseconds(LastAutoSaveTime.Ticks) >= AutoSaveIntervalValue * 1000 Then
+            If LogService.TicksToMilliseconds(dataCorrente.Ticks) - LogService.TicksToMilliseconds(LastAutoSaveTime.Ticks) >= AutoSaveIntervalValue * 1000 Then
                 Gestione_Log_Mid_Save(primafinestra, ultimafinestra)
                 LastAutoSaveTime = dataCorrente
             End If
@@ -182,9 +182,9 @@ Public Class LogClass
             ' Splitting closes the current files with Splitted = True, which numbers them _F1, _F2
             ' and so on. It then starts a new session with the parameters stored for this mode, so
             ' setting changes apply from the next file.
-            If ApplicationState.LogService.TicksToMilliseconds(dataCorrente.Ticks) - ApplicationState.LogService.TicksToMilliseconds(LastStopAndRestartTime.Ticks) >= StopAndRestartIntervalValue * 1000 Then
+            If LogService.TicksToMilliseconds(dataCorrente.Ticks) - LogService.TicksToMilliseconds(LastStopAndRestartTime.Ticks) >= StopAndRestartIntervalValue * 1000 Then
                 Gestione_Log_End(primafinestra, ultimafinestra, True, "")
-                Gestione_Log_Start(ApplicationState.LogService.LogParametersByMode(MYLOGMODE), primafinestra, ultimafinestra)
+                Gestione_Log_Start(LogService.LogParametersByMode(MYLOGMODE), primafinestra, ultimafinestra)
                 ' Set after Gestione_Log_Start, which had set it to the new InizioLog.
                 LastStopAndRestartTime = dataCorrente
             End If
@@ -192,7 +192,7 @@ Public Class LogClass
 
         ' soglia is 0, so a row is composed on every call unless the clock moved backwards.
         ' Spacing by intervallo_usato is applied in WriteLogRow.
-        If ApplicationState.LogService.TicksToMilliseconds(dataCorrente.Ticks) - ApplicationState.LogService.TicksToMilliseconds(LastTime.Ticks) >= soglia Or OneSingleRow Then
+        If LogService.TicksToMilliseconds(dataCorrente.Ticks) - LogService.TicksToMilliseconds(LastTime.Ticks) >= soglia Or OneSingleRow Then
             LastTime = dataCorrente
             ritorno = Log_ComposizioneRigaData(dataCorrente, primafinestra, ultimafinestra, intervallo_usato)
         End If
@@ -254,8 +254,8 @@ Public Class LogClass
         If Splitted Then
             ' The counter is per mode and keeps rising over the whole run of splits. Example: the
             ' third split saves with suffix _F3.
-            ApplicationState.LogService.LogFilesNumber(MYLOGMODE) += 1
-            Suffix = "_F" & CStr(ApplicationState.LogService.LogFilesNumber(MYLOGMODE)).Trim()
+            LogService.LogFilesNumber(MYLOGMODE) += 1
+            Suffix = "_F" & CStr(LogService.LogFilesNumber(MYLOGMODE)).Trim()
         End If
 
         start_Long = Environment.TickCount
@@ -437,9 +437,9 @@ Public Class LogClass
 
             ' Split files are recorded so the final save can renumber them.
             If Splitted Then
-                ApplicationState.LogService.EtlLogFilesList(MYLOGMODE).Add(finalETLFileName)
+                LogService.EtlLogFilesList(MYLOGMODE).Add(finalETLFileName)
             End If
-            EliminoFileTemporaneiERinominoFileIntermedi(finalETLFileName, percorso_eccezione, MidSave, Splitted, ApplicationState.LogService.EtlLogFilesList(MYLOGMODE))
+            EliminoFileTemporaneiERinominoFileIntermedi(finalETLFileName, percorso_eccezione, MidSave, Splitted, LogService.EtlLogFilesList(MYLOGMODE))
         End If
 
         If (logEBL Or MidSave) And finalEBLFileName <> "" Then
@@ -472,9 +472,9 @@ Public Class LogClass
                 End If
 
                 If Splitted Then
-                    ApplicationState.LogService.EblLogFilesList(MYLOGMODE).Add(finalEBLFileName)
+                    LogService.EblLogFilesList(MYLOGMODE).Add(finalEBLFileName)
                 End If
-                EliminoFileTemporaneiERinominoFileIntermedi(finalEBLFileName, percorso_eccezione, MidSave, Splitted, ApplicationState.LogService.EblLogFilesList(MYLOGMODE))
+                EliminoFileTemporaneiERinominoFileIntermedi(finalEBLFileName, percorso_eccezione, MidSave, Splitted, LogService.EblLogFilesList(MYLOGMODE))
 
                 ' Each mode remembers its own folder, independent of SezioneLog: MANUAL under
                 ' ManualLog, FIXEDAREA under BackGroundLog, the others under Log.
@@ -541,9 +541,9 @@ Public Class LogClass
                 End If
 
                 If Splitted Then
-                    ApplicationState.LogService.MdfLogFilesList(MYLOGMODE).Add(finalMDFFileName)
+                    LogService.MdfLogFilesList(MYLOGMODE).Add(finalMDFFileName)
                 End If
-                EliminoFileTemporaneiERinominoFileIntermedi(finalMDFFileName, percorso_eccezione, MidSave, Splitted, ApplicationState.LogService.MdfLogFilesList(MYLOGMODE))
+                EliminoFileTemporaneiERinominoFileIntermedi(finalMDFFileName, percorso_eccezione, MidSave, Splitted, LogService.MdfLogFilesList(MYLOGMODE))
             End If
 
             Select Case MYLOGMODE
@@ -627,7 +627,7 @@ Public Class LogClass
 
         ' The pad width is the digit count of the split counter. Example: after 12 splits the
         ' width is 2, so _F3 becomes _F03 and the final file becomes _F13.
-        len = CStr(ApplicationState.LogService.LogFilesNumber(MYLOGMODE)).Trim.Length
+        len = CStr(LogService.LogFilesNumber(MYLOGMODE)).Trim.Length
         cartella = IO.Path.GetDirectoryName(fullfilename)
         nomeBase = IO.Path.GetFileNameWithoutExtension(fullfilename)
 
@@ -678,10 +678,10 @@ Public Class LogClass
 
             ' The final file takes the number after the last split, so the series reads _F1 ...
             ' _Fn, then _Fn+1.
-            If ApplicationState.LogService.LogFilesNumber(MYLOGMODE) > 0 Then
+            If LogService.LogFilesNumber(MYLOGMODE) > 0 Then
                 Dim partA As String, partD As String
                 partA = fullfilename
-                partD = cartella & "\" & nomeBase & "_F" & CStr(ApplicationState.LogService.LogFilesNumber(MYLOGMODE) + 1).Trim.PadLeft(len, "0"c) & "." & Estensione
+                partD = cartella & "\" & nomeBase & "_F" & CStr(LogService.LogFilesNumber(MYLOGMODE) + 1).Trim.PadLeft(len, "0"c) & "." & Estensione
                 If partA <> partD Then
                     If System.IO.File.Exists(partD) Then
                         System.IO.File.Delete(partD)
@@ -774,11 +774,11 @@ Public Class LogClass
             Case LogModeEnum.GENERAL
                 AppContext.AppContext.MainForm.SBL_LogGeneraleInfo.Text = ""
                 AppContext.AppContext.MainForm.SBL_LogGeneraleInfo.Visible = False
-                ApplicationState.LogService.RefreshLogIndicators()
+                LogService.RefreshLogIndicators()
             Case LogModeEnum.MANUAL
                 AppContext.AppContext.MainForm.SBL_LogManualeInfo.Text = ""
                 AppContext.AppContext.MainForm.SBL_LogManualeInfo.Visible = False
-                ApplicationState.LogService.RefreshLogIndicators()
+                LogService.RefreshLogIndicators()
         End Select
 
         ' LogRows is reset here, so Gestione_Log_Save must run first.
@@ -1129,7 +1129,7 @@ Public Class LogClass
             If TimeOptionIndex = 0 Then
                 ' Example: a row 1234 ms after InizioLog gives 1.234, and the period is then
                 ' replaced by the separator from GET_SEPARATORE.
-                stringa_al_secondo = NUM_to_STRINGA_decimali((ApplicationState.LogService.TicksToMilliseconds(riga.Tempo_Date.Ticks) - ApplicationState.LogService.TicksToMilliseconds(InizioLog.Ticks)) / 1000, 3)
+                stringa_al_secondo = NUM_to_STRINGA_decimali((LogService.TicksToMilliseconds(riga.Tempo_Date.Ticks) - LogService.TicksToMilliseconds(InizioLog.Ticks)) / 1000, 3)
                 separatore = GET_SEPARATORE()
                 SostituisciStringa(stringa_al_secondo, ".", separatore)
                 h = h & stringa_al_secondo & " ; "
@@ -1281,52 +1281,52 @@ Public Class LogClass
                             ' UBound fails on an unallocated array, so LogTriggerTimeTicks must
                             ' exist before the first edge.
                             ReDim Preserve MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks) + 1)
-                            MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks)) = ApplicationState.LogService.TicksToMilliseconds(dataMisura.Ticks)
+                            MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks)) = LogService.TicksToMilliseconds(dataMisura.Ticks)
                             caso2 = True
-                            ApplicationState.LogService.SetTriggerLoggingState(CurCondVal, MYLOGMODE)
+                            LogService.SetTriggerLoggingState(CurCondVal, MYLOGMODE)
                             CondizionetriggerPerLoggare_memorizzata = CurCondVal
                         End If
                     Else
                         If CondizionetriggerPerLoggare_memorizzata Then 'PER TRIGGER MODE
                             ReDim Preserve MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks) + 1)
-                            MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks)) = ApplicationState.LogService.TicksToMilliseconds(dataMisura.Ticks)
+                            MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks)) = LogService.TicksToMilliseconds(dataMisura.Ticks)
                             caso2 = True
-                            ApplicationState.LogService.SetTriggerLoggingState(CurCondVal, MYLOGMODE)
+                            LogService.SetTriggerLoggingState(CurCondVal, MYLOGMODE)
                             CondizionetriggerPerLoggare_memorizzata = CurCondVal
                         End If
                     End If
                 Else
                     ' Without a trigger, the reported state is always logging.
-                    ApplicationState.LogService.SetTriggerLoggingState(True, MYLOGMODE)
+                    LogService.SetTriggerLoggingState(True, MYLOGMODE)
                 End If
             Case LogModeEnum.FIXEDAREA
                 If triggerModeLogging.Enabled Then
                     If CurCondVal Then
                         If Not (CondizionetriggerPerLoggare_memorizzata) Then 'PER TRIGGER MODE
                             ReDim Preserve MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks) + 1)
-                            MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks)) = ApplicationState.LogService.TicksToMilliseconds(dataMisura.Ticks)
+                            MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks)) = LogService.TicksToMilliseconds(dataMisura.Ticks)
                             caso2 = True
-                            ApplicationState.LogService.SetTriggerLoggingState(CurCondVal, MYLOGMODE)
+                            LogService.SetTriggerLoggingState(CurCondVal, MYLOGMODE)
                             CondizionetriggerPerLoggare_memorizzata = CurCondVal
                         End If
                     Else
                         If CondizionetriggerPerLoggare_memorizzata Then 'PER TRIGGER MODE
                             ReDim Preserve MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks) + 1)
-                            MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks)) = ApplicationState.LogService.TicksToMilliseconds(dataMisura.Ticks)
+                            MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks)) = LogService.TicksToMilliseconds(dataMisura.Ticks)
                             caso2 = True
-                            ApplicationState.LogService.SetTriggerLoggingState(CurCondVal, MYLOGMODE)
+                            LogService.SetTriggerLoggingState(CurCondVal, MYLOGMODE)
                             CondizionetriggerPerLoggare_memorizzata = CurCondVal
                         End If
                     End If
                 Else
-                    ApplicationState.LogService.SetTriggerLoggingState(True, MYLOGMODE)
+                    LogService.SetTriggerLoggingState(True, MYLOGMODE)
                 End If
             Case LogModeEnum.MANUAL
         End Select
 
         ' The MARKER column is always last and is 1 only in GENERAL mode while the marker is
         ' active.
-        If ApplicationState.LogService.MarkerActive And MYLOGMODE = LogModeEnum.GENERAL Then
+        If LogService.MarkerActive And MYLOGMODE = LogModeEnum.GENERAL Then
             CHprjVAr_actual_num += 1
             MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).Temp_ValoriDECU(CHprjVAr_actual_num) = 1
             MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).Temp_ValoriL(CHprjVAr_actual_num) = CULng(1)
@@ -1395,7 +1395,7 @@ Public Class LogClass
             ' Post-trigger tail: rows keep being accepted for triggerModeLogging_sAfter seconds
             ' after the last row that met the condition. Example: sAfter = 5, last good row at
             ' 99.8 s and this row at 104.5 s give 4700 ms, which is within 5000 ms.
-            diff = ApplicationState.LogService.TicksToMilliseconds(rigaValori.Tempo_Date.Ticks) - ApplicationState.LogService.TicksToMilliseconds(triggerModeLogging_LastGoodResultTime.Ticks)
+            diff = LogService.TicksToMilliseconds(rigaValori.Tempo_Date.Ticks) - LogService.TicksToMilliseconds(triggerModeLogging_LastGoodResultTime.Ticks)
             If diff <= triggerModeLogging_sAfter * 1000 Then
                 Log_Sample_Pool_Valid = True
             End If
@@ -1421,8 +1421,8 @@ Public Class LogClass
                         End If
                         ' Only rows newer than the last written one are replayed, so nothing
                         ' already in the file is repeated or written out of order.
-                        If ApplicationState.LogService.TicksToMilliseconds(ManualModeFIFO_Acquisizioni_logger_Buffer(icount_MANUAL_FIFO).Tempo_Date.Ticks) > ApplicationState.LogService.TicksToMilliseconds(Lora_dataUltimoDatoLogSuFile.Ticks) Then
-                            If (LogRows = 0 Or ApplicationState.LogService.TicksToMilliseconds(ManualModeFIFO_Acquisizioni_logger_Buffer(icount_MANUAL_FIFO).Tempo_Date.Ticks) - ApplicationState.LogService.TicksToMilliseconds(Lora_dataUltimoDatoLogSuFile.Ticks) >= intervallo_usato) Then
+                        If LogService.TicksToMilliseconds(ManualModeFIFO_Acquisizioni_logger_Buffer(icount_MANUAL_FIFO).Tempo_Date.Ticks) > LogService.TicksToMilliseconds(Lora_dataUltimoDatoLogSuFile.Ticks) Then
+                            If (LogRows = 0 Or LogService.TicksToMilliseconds(ManualModeFIFO_Acquisizioni_logger_Buffer(icount_MANUAL_FIFO).Tempo_Date.Ticks) - LogService.TicksToMilliseconds(Lora_dataUltimoDatoLogSuFile.Ticks) >= intervallo_usato) Then
                                 'considero come buona la prima acquisizione o quelle che seguono a patto che dopo la prima sia trascorso almeno il tempo LogTime
                                 ETLLogPrintLine(FileNumber, ManualModeFIFO_Acquisizioni_logger_Buffer(icount_MANUAL_FIFO))
                                 MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).WriteBinaryDataToCurrentPart(ManualModeFIFO_Acquisizioni_logger_Buffer(icount_MANUAL_FIFO))
@@ -1451,7 +1451,7 @@ Public Class LogClass
                         End If
                         ' LogRows = 0 lets the first row through without looking at
                         ' Lora_dataUltimoDatoLogSuFile, which Gestione_Log_Start does not reset.
-                        If (LogRows = 0 Or ApplicationState.LogService.TicksToMilliseconds(ManualModeFIFO_Log_Row_Buffer(icount_MANUAL_FIFO).Tempo_Date.Ticks) - ApplicationState.LogService.TicksToMilliseconds(Lora_dataUltimoDatoLogSuFile.Ticks) >= intervallo_usato) Then
+                        If (LogRows = 0 Or LogService.TicksToMilliseconds(ManualModeFIFO_Log_Row_Buffer(icount_MANUAL_FIFO).Tempo_Date.Ticks) - LogService.TicksToMilliseconds(Lora_dataUltimoDatoLogSuFile.Ticks) >= intervallo_usato) Then
                             'attenzione che i pacchetti vengono accettati se uguali o piu' recenti dell'ultimo accettato
                             ETLLogPrintLine(FileNumber, ManualModeFIFO_Log_Row_Buffer(icount_MANUAL_FIFO))
                             MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).WriteBinaryDataToCurrentPart(ManualModeFIFO_Log_Row_Buffer(icount_MANUAL_FIFO))
@@ -1480,7 +1480,7 @@ Public Class LogClass
             ' A trigger edge forces the row out even when the interval has not elapsed, so the
             ' edge time appears in the file. Example: interval 1000 ms, last row at 10.0 s, edge
             ' at 10.3 s: the 10.3 s row is still written.
-            If LogRows = 0 Or ApplicationState.LogService.TicksToMilliseconds(rigaValori.Tempo_Date.Ticks) - ApplicationState.LogService.TicksToMilliseconds(Lora_dataUltimoDatoLogSuFile.Ticks) >= intervallo_usato Or fronteTrigger Then
+            If LogRows = 0 Or LogService.TicksToMilliseconds(rigaValori.Tempo_Date.Ticks) - LogService.TicksToMilliseconds(Lora_dataUltimoDatoLogSuFile.Ticks) >= intervallo_usato Or fronteTrigger Then
                 'attenzione che i pacchetti vengono accettati se uguali o piu' recenti dell'ultimo accettato
                 ETLLogPrintLine(FileNumber, rigaValori)
                 MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).WriteBinaryDataToCurrentPart(rigaValori)
@@ -1499,11 +1499,11 @@ Public Class LogClass
             ' so it can be written once the trigger fires.
             ManualModeFIFO_Log_Row_Buffer.Insert(0, rigaValori)
             'memorizza solo le righe entro il tempo di pre-trigger
-            Dim start_time As Double = ApplicationState.LogService.TicksToMilliseconds(rigaValori.Tempo_Date.Ticks) - (triggerModeLogging_sBefore * 1000)
+            Dim start_time As Double = LogService.TicksToMilliseconds(rigaValori.Tempo_Date.Ticks) - (triggerModeLogging_sBefore * 1000)
             Dim cst As Integer = ManualModeFIFO_Log_Row_Buffer.Count
             For icountrigg As Integer = cst - 1 To 0 Step -1
                 Dim datacorrentemisura As acquisizione = ManualModeFIFO_Log_Row_Buffer(icountrigg)
-                If ApplicationState.LogService.TicksToMilliseconds(datacorrentemisura.Tempo_Date.Ticks) < start_time Then
+                If LogService.TicksToMilliseconds(datacorrentemisura.Tempo_Date.Ticks) < start_time Then
                     ManualModeFIFO_Log_Row_Buffer.RemoveAt(icountrigg)
                 End If
             Next
@@ -1552,7 +1552,7 @@ Public Class LogClass
                             Dim cx As CtrlWinClass = App.DeviceStatus.CalibrationTools.FindControlById(finestraColonna, idControllo, payload10)
                             Dim nomeDevice As String = IO.Path.GetFileNameWithoutExtension(cx.DbMisBase_get())
                             Dim canaleValido As Boolean = False
-                            canaleValido = ApplicationState.LogService.IsControlLoggable(cx, False, False)
+                            canaleValido = LogService.IsControlLoggable(cx, False, False)
                             If canaleValido Then
                                 ' Type 11 always uses its custom title.
                                 If cx.tipo = 11 Then
@@ -1633,7 +1633,7 @@ Public Class LogClass
                                 massimo = cx.Custom_TEXTCONTROL_LimMaximum_ING_scaled
                             End If
                             Dim canaleValido As Boolean = False
-                            canaleValido = ApplicationState.LogService.IsControlLoggable(cx, False, False)
+                            canaleValido = LogService.IsControlLoggable(cx, False, False)
                             If canaleValido Then
                                 conteggioControlli += 1
                                 ' CurrentPartControls follows the same order as Channels.
@@ -1827,7 +1827,7 @@ Public Class LogClass
                                 massimo = cx.Custom_TEXTCONTROL_LimMaximum_ING_scaled
                             End If
                             Dim canaleValido As Boolean = False
-                            canaleValido = ApplicationState.LogService.IsControlLoggable(cx, False, False)
+                            canaleValido = LogService.IsControlLoggable(cx, False, False)
                             If canaleValido Then
                                 conteggioControlli += 1
                                 MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).CurrentPartControls(conteggioControlli - 1) = cx

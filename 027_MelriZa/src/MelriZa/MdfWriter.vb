@@ -873,7 +873,7 @@ Public Class MDFWriter
             ' The tick difference from the start, converted with TicksToMilliseconds, is divided
             ' by 1000 and shifted by the first timestamp. A difference of 2500 with a first time
             ' of 0.1 gives 2.6.
-            Dim CH_Trigger_time As Double = (Parteo.LogTriggerTimeTicks(puddu) - ApplicationState.LogService.TicksToMilliseconds(Parteo.Parte_DataInizio.Ticks)) / 1000 + GetFirstTime()
+            Dim CH_Trigger_time As Double = (Parteo.LogTriggerTimeTicks(puddu) - LogService.TicksToMilliseconds(Parteo.Parte_DataInizio.Ticks)) / 1000 + GetFirstTime()
             NumberInBuffer(CH_Trigger_time, TRBuffer, Indice)
 
             Dim Time_Pre_Trigger As Double = 0

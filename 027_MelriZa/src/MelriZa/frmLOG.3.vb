@@ -33,7 +33,7 @@ Partial Public Class frmLog
 
         ' This slot is indexed by the mode value itself, whereas the writes after start use the
         ' fixed indexes 0 for GENERAL and 1 for FIXEDAREA.
-        ApplicationState.LogService.MODioArr(_currentLog.MYLOGMODE) = 0
+        LogService.MODioArr(_currentLog.MYLOGMODE) = 0
 
         Dim Logdir As String = ""
 
@@ -52,10 +52,10 @@ Partial Public Class frmLog
                 Dim iMarkerColor As Integer
                 iMarkerColor = GetIntColorFromNET(MarkerColor1)
                 MarkerColorPreview.BackColor = MarkerColor1
-                ApplicationState.LogService.BAN_TEXT_MarkerColor = iMarkerColor
+                LogService.BAN_TEXT_MarkerColor = iMarkerColor
                 ' The marker color is saved only for GENERAL, as its integer form under the Log
                 ' section.
-                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "MarkerColor", CStr(ApplicationState.LogService.BAN_TEXT_MarkerColor).Trim, False, False)
+                AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "MarkerColor", CStr(LogService.BAN_TEXT_MarkerColor).Trim, False, False)
 
                 Dim x As Double
 
@@ -353,17 +353,17 @@ Partial Public Class frmLog
             Case LogModeEnum.GENERAL
                 ' The last-trigger flag is cleared before the mode is marked active, so a new
                 ' session does not begin from a trigger state left by an earlier one.
-                ApplicationState.LogService.GeneralLastTriggerOn = False
-                ApplicationState.LogService.GeneralLogActive = True
+                LogService.GeneralLastTriggerOn = False
+                LogService.GeneralLogActive = True
             Case LogModeEnum.FIXEDAREA
-                ApplicationState.LogService.FixedAreaLastTriggerOn = False
-                ApplicationState.LogService.FixedAreaLogActive = True
+                LogService.FixedAreaLastTriggerOn = False
+                LogService.FixedAreaLogActive = True
             Case LogModeEnum.MANUAL
-                ApplicationState.LogService.ManualLastTriggerOn = False
-                ApplicationState.LogService.ManualLogActive = True
+                LogService.ManualLastTriggerOn = False
+                LogService.ManualLogActive = True
                 ' The record button's visibility follows ShowManualRecordButton, but it is enabled
                 ' in every case, so it works as soon as it is shown.
-                AppContext.AppContext.MainForm.SBL_LogManRec.Visible = ApplicationState.LogService.ShowManualRecordButton
+                AppContext.AppContext.MainForm.SBL_LogManRec.Visible = LogService.ShowManualRecordButton
                 AppContext.AppContext.MainForm.SBL_LogManRec.Enabled = True
                 ' Manual mode ignores the form's trigger fields: no seconds before or after, no
                 ' forEver, and a fixed formula that is then enabled. This matches saving none of
@@ -401,14 +401,14 @@ Partial Public Class frmLog
             Case LogModeEnum.GENERAL
                 ' GENERAL keeps its parameters and queues in slot 0 and FIXEDAREA in slot 1.
                 ' MANUAL uses neither slot, and nothing of it is reset here.
-                ApplicationState.LogService.MemIOArr(0) = fsl
-                ApplicationState.LogService.MODioArr(0) = 0
+                LogService.MemIOArr(0) = fsl
+                LogService.MODioArr(0) = 0
 
                 ' Inizializza la coda di inseguimento
-                ApplicationState.LogService.KD1(0) = New List(Of String)
-                ApplicationState.LogService.KD1(0).Clear()
-                ApplicationState.LogService.KD(0) = New List(Of String)
-                ApplicationState.LogService.KD(0).Clear()
+                LogService.KD1(0) = New List(Of String)
+                LogService.KD1(0).Clear()
+                LogService.KD(0) = New List(Of String)
+                LogService.KD(0).Clear()
                 ' The start sound is played only for GENERAL. Background mode returns at once, and
                 ' a playback error is only printed, so it cannot keep the form from closing.
                 If GetFreezeRayStatus() = True Then
@@ -420,14 +420,14 @@ Partial Public Class frmLog
                 End If
 
             Case LogModeEnum.FIXEDAREA
-                ApplicationState.LogService.MemIOArr(1) = fsl
-                ApplicationState.LogService.MODioArr(1) = 0
+                LogService.MemIOArr(1) = fsl
+                LogService.MODioArr(1) = 0
 
                 ' Inizializza la coda di inseguimento
-                ApplicationState.LogService.KD1(1) = New List(Of String)
-                ApplicationState.LogService.KD1(1).Clear()
-                ApplicationState.LogService.KD(1) = New List(Of String)
-                ApplicationState.LogService.KD(1).Clear()
+                LogService.KD1(1) = New List(Of String)
+                LogService.KD1(1).Clear()
+                LogService.KD(1) = New List(Of String)
+                LogService.KD(1).Clear()
 
         End Select
 

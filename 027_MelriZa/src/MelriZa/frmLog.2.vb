@@ -23,7 +23,7 @@ Partial Public Class frmLog
         Select Case _currentLog.MYLOGMODE
 
             Case LogModeEnum.GENERAL, LogModeEnum.ONE
-                ApplicationState.LogService.ABILITA_CFG_LOG = True
+                LogService.ABILITA_CFG_LOG = True
                 MarkerGroup.Visible = True
                 ActivationGroup.Visible = True
                 WriteSpeedGroup.Visible = True
@@ -38,7 +38,7 @@ Partial Public Class frmLog
                 TargetHeight = MainLayout.Height + 50
                 Me.Height = TargetHeight
             Case LogModeEnum.FIXEDAREA
-                ApplicationState.LogService.ABILITA_CFG_LOG = True
+                LogService.ABILITA_CFG_LOG = True
                 MarkerGroup.Visible = False
                 ActivationGroup.Visible = True
                 WriteSpeedGroup.Visible = True
@@ -54,7 +54,7 @@ Partial Public Class frmLog
                 Me.Height = TargetHeight
             Case Else
 
-                ApplicationState.LogService.ABILITA_CFG_LOG = False
+                LogService.ABILITA_CFG_LOG = False
                 MarkerGroup.Visible = False
                 ActivationGroup.Visible = False
                 WriteSpeedGroup.Visible = False
@@ -144,7 +144,7 @@ Partial Public Class frmLog
         _logDirectory = Dir_Path
         RinfrescaOutputdirectoryValue(_logDirectory)
 
-        MarkerColorPreview.BackColor = GetNETColorFromInt(ApplicationState.LogService.LOG_Marker_color)
+        MarkerColorPreview.BackColor = GetNETColorFromInt(LogService.LOG_Marker_color)
 
 
         ' When the display is frozen, settings are saved as soon as the form loads, without

@@ -16,24 +16,24 @@ Partial Public Class frmLog
                 ' Dispose, Nothing and the Exist flag change together so the flag always matches
                 ' the reference. The window must exist here, or Dispose throws
                 ' NullReferenceException.
-                ApplicationState.LogService.LogFormEnabled.Dispose()
-                ApplicationState.LogService.LogFormEnabled = Nothing
-                ApplicationState.LogService.LogFormEnabledExist = False
+                LogService.LogFormEnabled.Dispose()
+                LogService.LogFormEnabled = Nothing
+                LogService.LogFormEnabledExist = False
 
                 AppContext.AppContext.MainForm.SBL_LogAutoIco.Visible = False
 
             Case LogModeEnum.FIXEDAREA 'LOG_FIXEDAREAMODE
 
-                ApplicationState.LogService.BackGroundLogEnabled.Dispose()
-                ApplicationState.LogService.BackGroundLogEnabled = Nothing
-                ApplicationState.LogService.BackGroundLogEnabledExist = False
+                LogService.BackGroundLogEnabled.Dispose()
+                LogService.BackGroundLogEnabled = Nothing
+                LogService.BackGroundLogEnabledExist = False
 
                 AppContext.AppContext.MainForm.SBL_LogFixedAreaAutoIco.Visible = False
 
             Case LogModeEnum.MANUAL 'LOG_MANUALMODE
-                ApplicationState.LogService.FormGestioneLogFileManualeRec.Dispose()
-                ApplicationState.LogService.FormGestioneLogFileManualeRec = Nothing
-                ApplicationState.LogService.FormGestioneLogFileManualeRecExist = False
+                LogService.FormGestioneLogFileManualeRec.Dispose()
+                LogService.FormGestioneLogFileManualeRec = Nothing
+                LogService.FormGestioneLogFileManualeRecExist = False
 
                 ' The manual icon is both hidden and disabled, while the other modes only hide
                 ' theirs.
@@ -44,7 +44,7 @@ Partial Public Class frmLog
 
         ' Runs after the mode's window is cleared, so the status it computes sees that window
         ' gone.
-        ApplicationState.LogService.UpdateLogStatus()
+        LogService.UpdateLogStatus()
 
         Me.Close()
     End Sub

@@ -45,7 +45,7 @@ Namespace MelriZa
                 Case LogModeEnum.GENERAL
                     MyPath = "Log"
                     ' Only the GENERAL mode calls this before its settings are read.
-                    ApplicationState.LogService.Carica()
+                    LogService.Carica()
                     Valore = StringModule.ValVirgole(AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, MyPath, "AlternativeTime", False))
                     LogAlternativeTime.Text = NUM_to_STRINGA_decimali_significativi(Valore, 3)
 

@@ -7,7 +7,7 @@ Partial Class frmLog
     ''' </summary>
     Private Sub HandleFormClosing(sender As Object, e As FormClosingEventArgs)
         ' The flag is cleared for every close reason, because CloseReason is not checked.
-        ApplicationState.LogService.IsFormOpen = False
+        LogService.IsFormOpen = False
     End Sub
 End Class
 End Namespace

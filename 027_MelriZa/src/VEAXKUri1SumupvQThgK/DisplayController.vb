@@ -267,7 +267,7 @@ Partial Friend Class DisplayController
         ' logging is on, and the write icon is hidden whenever LogService.IsWriteEnabled is False.
         CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.RetryCount).Image = back_img
         CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.RetryCount).Visible = MelriZaCommonModule.FormStates(FormIndex).LogEnable
-        If iuFauErhMHZQtTOM0FKF.LogService.IsWriteEnabled Then
+        If LogService.IsWriteEnabled Then
             CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.DelayMilliseconds).Image = write_img
             CType(ContentPanel.Controls.Item("info"), Windows.Forms.StatusStrip).Items(CalibrationTools.DelayMilliseconds).Visible = MelriZaCommonModule.FormStates(FormIndex).LogEnable
         Else
@@ -296,12 +296,12 @@ Partial Friend Class DisplayController
 
         If MelriZaCommonModule.FormStates(FormIndex).LogEnable Then
             ' The flag is read from the controller registered for FormIndex in ItemControllers.
-            iuFauErhMHZQtTOM0FKF.LogService.ApplyFlag(MelriZaCommonModule.ItemControllers(FormIndex).IsFlagged)
+            LogService.ApplyFlag(MelriZaCommonModule.ItemControllers(FormIndex).IsFlagged)
         End If
 
 
-        If iuFauErhMHZQtTOM0FKF.LogService.NeedsUpdate Then
-            iuFauErhMHZQtTOM0FKF.LogService.UpdateNow()
+        If LogService.NeedsUpdate Then
+            LogService.UpdateNow()
         End If
 
         CalibrationTools.UpdateCommandVisibility()

@@ -181,7 +181,7 @@ Partial Friend Class DisplayController
                     End If
                     ' The strip chart is re-entered so its tracks follow the new order.
                     If MelriZaCommonModule.FormStates(FormIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then ChartPane.EnterDisplayMode(False, MelriZaCommonModule.FormStates(FormIndex).Multiple_Track)
-                    If MelriZaCommonModule.FormStates(FormIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(MelriZaCommonModule.ItemControllers(FormIndex).IsFlagged)
+                    If MelriZaCommonModule.FormStates(FormIndex).LogEnable Then LogService.UpdateLogState(MelriZaCommonModule.ItemControllers(FormIndex).IsFlagged)
                 End If
 
             Case "WINEDITOR_POPUP_SAVE"
@@ -250,7 +250,7 @@ Partial Friend Class DisplayController
             End If
         End If
         ' The log state is refreshed after any change to the item set.
-        If MelriZaCommonModule.FormStates(FormIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(MelriZaCommonModule.ItemControllers(FormIndex).IsFlagged)
+        If MelriZaCommonModule.FormStates(FormIndex).LogEnable Then LogService.UpdateLogState(MelriZaCommonModule.ItemControllers(FormIndex).IsFlagged)
         RefreshSelection(3, False)
     End Sub
 
@@ -260,7 +260,7 @@ Partial Friend Class DisplayController
     ''' </summary>
     Public Sub RedoAndFocus()
         Redo()
-        If MelriZaCommonModule.FormStates(FormIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(MelriZaCommonModule.ItemControllers(FormIndex).IsFlagged)
+        If MelriZaCommonModule.FormStates(FormIndex).LogEnable Then LogService.UpdateLogState(MelriZaCommonModule.ItemControllers(FormIndex).IsFlagged)
         ContentPanel.Focus()
     End Sub
 
@@ -269,7 +269,7 @@ Partial Friend Class DisplayController
     ''' </summary>
     Public Sub ReloadAndFocus()
         Undo()
-        If MelriZaCommonModule.FormStates(FormIndex).LogEnable Then ApplicationState.LogService.UpdateLogState(MelriZaCommonModule.ItemControllers(FormIndex).IsFlagged)
+        If MelriZaCommonModule.FormStates(FormIndex).LogEnable Then LogService.UpdateLogState(MelriZaCommonModule.ItemControllers(FormIndex).IsFlagged)
 
         ContentPanel.Focus()
 

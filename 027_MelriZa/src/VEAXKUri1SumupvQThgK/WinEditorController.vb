@@ -339,13 +339,13 @@ Partial Friend Class DisplayController
                 End Select
 
                 If issubscadaeditmod Then
-                    If ApplicationState.LogService.IsClockRunning Then
+                    If LogService.IsClockRunning Then
                         iconaclock = My.Resources.ClockWorking
                     Else
                         iconaclock = My.Resources.ClockStill
                     End If
-                    If ApplicationState.LogService.HasFrames Then
-                        If ApplicationState.LogService.IsFrameActive Then
+                    If LogService.HasFrames Then
+                        If LogService.IsFrameActive Then
                             pgif = My.Resources.fotogrammiATTIVO2
                         Else
                             pgif = My.Resources.fotogrammi2
@@ -378,7 +378,7 @@ Partial Friend Class DisplayController
                 If issubscadaeditmod Then
                     ' The flagged branch tests IsLogClockRunning, while the other branch tests
                     ' IsClockRunning.
-                    If ApplicationState.LogService.IsLogClockRunning Then
+                    If LogService.IsLogClockRunning Then
                         iconaclock = My.Resources.ClockWorking
                     Else
                         iconaclock = My.Resources.ClockStill

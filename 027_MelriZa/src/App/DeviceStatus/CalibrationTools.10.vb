@@ -109,14 +109,14 @@ Namespace App.DeviceStatus
                 AppContext.AppContext.MainForm.AlarmSeparator.Visible = True
                 AppContext.AppContext.MainForm.PotCommandVisible = True
                 AppContext.AppContext.MainForm.PotSeparator.Visible = True
-                AppContext.AppContext.MainForm.LogF3CommandVisible = ApplicationState.LogService.GetGlobalLogCount(0) > 0 Or ApplicationState.LogService.UseFormatLogFN
-                AppContext.AppContext.MainForm.LogManMainCommandVisible = ApplicationState.LogService.EnableLogManMain And
-                    (ApplicationState.LogService.GetGlobalLogCount(4) > 0 Or ApplicationState.LogService.EnableCustomLogMan)
-                AppContext.AppContext.MainForm.WriteReadablePageCommandVisible = ApplicationState.LogService.GetGlobalLogPageCount() > 0
+                AppContext.AppContext.MainForm.LogF3CommandVisible = LogService.GetGlobalLogCount(0) > 0 Or LogService.UseFormatLogFN
+                AppContext.AppContext.MainForm.LogManMainCommandVisible = LogService.EnableLogManMain And
+                    (LogService.GetGlobalLogCount(4) > 0 Or LogService.EnableCustomLogMan)
+                AppContext.AppContext.MainForm.WriteReadablePageCommandVisible = LogService.GetGlobalLogPageCount() > 0
                 ' The spreadsheet export additionally needs an installed Excel of major version 12
                 ' or later.
-                AppContext.AppContext.MainForm.WriteReadableXLSPageCommandVisible = ApplicationState.LogService.GetGlobalLogPageCount() > 0 And IsExcelVersionSupported()
-                AppContext.AppContext.MainForm.LogFixedAreaCommand.Visible = ApplicationState.LogService.GetGlobalLogCount(1) > 0 Or ApplicationState.LogService.HistoryWindowEnabled
+                AppContext.AppContext.MainForm.WriteReadableXLSPageCommandVisible = LogService.GetGlobalLogPageCount() > 0 And IsExcelVersionSupported()
+                AppContext.AppContext.MainForm.LogFixedAreaCommand.Visible = LogService.GetGlobalLogCount(1) > 0 Or LogService.HistoryWindowEnabled
 
             End If
 

@@ -108,29 +108,29 @@ Partial Module CalibrationTools
 		ResetCalibrationStateIfInactive()
 		UpdateCommandVisibility()
 
-		If ApplicationState.LogService.IsLoggingActive Then
-			If AskBeforeStopping And ApplicationState.LogService.GetOptionFlag(0) = 0 Then
+		If LogService.IsLoggingActive Then
+			If AskBeforeStopping And LogService.GetOptionFlag(0) = 0 Then
 				Dim noArgs As String() = New String() {}
 				If DialogService.MessageBoxHelper.xMsgBox(AppContext.AppContext.MessageCatalog, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo, 200, noArgs) = MsgBoxResult.Yes Then
-					ApplicationState.LogService.StopLogging()
+					LogService.StopLogging()
 				End If
 			End If
 		End If
 
-		If ApplicationState.LogService.IsTracingActive Then
-			If AskBeforeStopping And ApplicationState.LogService.GetOptionFlag(1) = 0 Then
+		If LogService.IsTracingActive Then
+			If AskBeforeStopping And LogService.GetOptionFlag(1) = 0 Then
 				Dim noArgs As String() = New String() {}
 				If DialogService.MessageBoxHelper.xMsgBox(AppContext.AppContext.MessageCatalog, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo, 200, noArgs) = MsgBoxResult.Yes Then
-					ApplicationState.LogService.StopTracing()
+					LogService.StopTracing()
 				End If
 			End If
 		End If
 
-		If ApplicationState.LogService.IsRecordingActive Then
-			If AskBeforeStopping And ApplicationState.LogService.GetOptionFlag(4) = 0 Then
+		If LogService.IsRecordingActive Then
+			If AskBeforeStopping And LogService.GetOptionFlag(4) = 0 Then
 				Dim noArgs As String() = New String() {}
 				If DialogService.MessageBoxHelper.xMsgBox(AppContext.AppContext.MessageCatalog, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo, 202, noArgs) = MsgBoxResult.Yes Then
-					ApplicationState.LogService.StopRecording()
+					LogService.StopRecording()
 				End If
 			End If
 		End If

@@ -689,13 +689,13 @@ Partial Module CalibrationTools
         RefreshWindowMenu()
 
         ' Hide runs before show, so if both are pending the grids end up visible.
-        If ApplicationState.LogService.HideGridsPending Then
+        If LogService.HideGridsPending Then
 
-            ApplicationState.LogService.SetGridsVisible(False)
+            LogService.SetGridsVisible(False)
         End If
-        If ApplicationState.LogService.ShowGridsPending Then
+        If LogService.ShowGridsPending Then
 
-            ApplicationState.LogService.SetGridsVisible(True)
+            LogService.SetGridsVisible(True)
         End If
 
         ' The cursor and polling are restored only after every window has been handled.
