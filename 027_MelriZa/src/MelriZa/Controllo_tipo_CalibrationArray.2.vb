@@ -712,42 +712,42 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 SplitGridE2D.Visible = FormStates(_currentIndex).Base.Parola_Ok
 
                 If KeyCurWin.GridIsVisible Then
-                    MenuChecks.MenuItemChecks.SetItemChecked(ToolStripVettore.Items("BUTTON10"))
+                    MenuItemChecks.SetItemChecked(ToolStripVettore.Items("BUTTON10"))
                 Else
-                    MenuChecks.MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON10"))
+                    MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON10"))
                 End If
 
                 ' Types 1, 2 and 3 check BUTTON11, BUTTON12 and BUTTON13 respectively, and 0
                 ' clears all three. Any other value leaves the checks as they are.
                 Select Case KeyCurWin.TwoDChartType
                     Case 0
-                        MenuChecks.MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON11"))
-                        MenuChecks.MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON13"))
-                        MenuChecks.MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON12"))
+                        MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON11"))
+                        MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON13"))
+                        MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON12"))
                     Case 1
-                        MenuChecks.MenuItemChecks.SetItemChecked(ToolStripVettore.Items("BUTTON11"))
-                        MenuChecks.MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON13"))
-                        MenuChecks.MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON12"))
+                        MenuItemChecks.SetItemChecked(ToolStripVettore.Items("BUTTON11"))
+                        MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON13"))
+                        MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON12"))
                     Case 2
-                        MenuChecks.MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON11"))
-                        MenuChecks.MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON13"))
-                        MenuChecks.MenuItemChecks.SetItemChecked(ToolStripVettore.Items("BUTTON12"))
+                        MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON11"))
+                        MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON13"))
+                        MenuItemChecks.SetItemChecked(ToolStripVettore.Items("BUTTON12"))
                     Case 3
-                        MenuChecks.MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON11"))
-                        MenuChecks.MenuItemChecks.SetItemChecked(ToolStripVettore.Items("BUTTON13"))
-                        MenuChecks.MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON12"))
+                        MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON11"))
+                        MenuItemChecks.SetItemChecked(ToolStripVettore.Items("BUTTON13"))
+                        MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON12"))
                 End Select
 
                 If KeyCurWin.ThreeDChartIsVisible Then
-                    MenuChecks.MenuItemChecks.SetItemChecked(ToolStripVettore.Items("BUTTON14"))
+                    MenuItemChecks.SetItemChecked(ToolStripVettore.Items("BUTTON14"))
                 Else
-                    MenuChecks.MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON14"))
+                    MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON14"))
                 End If
 
                 If KeyCurWin.TwoDChartSingleCurve Then
-                    MenuChecks.MenuItemChecks.SetItemChecked(MenuStrip2d.Items("BUTTON15"))
+                    MenuItemChecks.SetItemChecked(MenuStrip2d.Items("BUTTON15"))
                 Else
-                    MenuChecks.MenuItemChecks.SetItemUnchecked(MenuStrip2d.Items("BUTTON15"))
+                    MenuItemChecks.SetItemUnchecked(MenuStrip2d.Items("BUTTON15"))
                 End If
 
                 oggetto_in_modifica_locale = CreaOggettoInModifica()

@@ -53,17 +53,17 @@ Public Class clsWindowMessaging
                 ' The raw parameters are stored together with the caller flag so the receiver can
                 ' tell the request came by message. The protection string is reset to empty each
                 ' time.
-                CalibrationData.ActiveWindowProvider.subPasswordClear.nWParam = m.WParam.ToInt32()
-                CalibrationData.ActiveWindowProvider.subPasswordClear.nLParam = m.LParam.ToInt32()
-                CalibrationData.ActiveWindowProvider.subPasswordClear.bCallbyWindowsMessaging = True
-                CalibrationData.ActiveWindowProvider.subPasswordClear.strCalibrationProtectionStringforTouchScreenConfiguration = ""
+                ActiveWindowProvider.subPasswordClear.nWParam = m.WParam.ToInt32()
+                ActiveWindowProvider.subPasswordClear.nLParam = m.LParam.ToInt32()
+                ActiveWindowProvider.subPasswordClear.bCallbyWindowsMessaging = True
+                ActiveWindowProvider.subPasswordClear.strCalibrationProtectionStringforTouchScreenConfiguration = ""
 
             Case CommonModuleAC.WM_ECTDN_NEW_CALIBRATION_PASSWORD
                 ' Same pattern as the clear request, for a new password.
-                CalibrationData.ActiveWindowProvider.subPasswordNew.nWParam = m.WParam.ToInt32()
-                CalibrationData.ActiveWindowProvider.subPasswordNew.nLParam = m.LParam.ToInt32()
-                CalibrationData.ActiveWindowProvider.subPasswordNew.bCallbyWindowsMessaging = True
-                CalibrationData.ActiveWindowProvider.subPasswordNew.strCalibrationProtectionStringforTouchScreenConfiguration = ""
+                ActiveWindowProvider.subPasswordNew.nWParam = m.WParam.ToInt32()
+                ActiveWindowProvider.subPasswordNew.nLParam = m.LParam.ToInt32()
+                ActiveWindowProvider.subPasswordNew.bCallbyWindowsMessaging = True
+                ActiveWindowProvider.subPasswordNew.strCalibrationProtectionStringforTouchScreenConfiguration = ""
             Case CommonModuleAC.WM_ECTDN_SUSPENDCOMMUNICATION
                 ' Messages whose WParam is this display's own window id are ignored, and only
                 ' LParam 1 sets the flag.

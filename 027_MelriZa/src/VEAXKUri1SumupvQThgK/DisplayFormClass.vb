@@ -394,7 +394,7 @@ Namespace VEAXKUri1SumupvQThgK
                     ContentPanel.Refresh()
 
                     'Per aggiornare eventuale scrollbar multiwindow/ multifinestra
-                    Dim myTabContainer As MelriZa.UserControlTabContainer = App.DeviceStatus.CalibrationTools.FindPageByKey(CalibrationData.ActiveWindowProvider.GetActiveWindowKey())
+                    Dim myTabContainer As MelriZa.UserControlTabContainer = App.DeviceStatus.CalibrationTools.FindPageByKey(ActiveWindowProvider.GetActiveWindowKey())
                     ' In multi-window view the tab container's bar must relayout to account for
                     ' the new scrollbar.
                     If myTabContainer IsNot Nothing Then

@@ -26,7 +26,7 @@ Partial Friend Class DisplayController
         ' ChildForm must be a ChildForm_NATIVE or a ChildForm_METRO to match IsMetroStyle, or
         ' these casts throw.
         If ChildForm IsNot Nothing Then
-            If Not CalibrationData.ActiveWindowProvider.IsMetroStyle Then
+            If Not ActiveWindowProvider.IsMetroStyle Then
                 ' The form is hidden before it is moved and sized, so when hidden is True it stays
                 ' hidden after this call.
                 CType(ChildForm, ChildForm_NATIVE).Visible = False
@@ -75,7 +75,7 @@ Partial Friend Class DisplayController
         End If
         RefreshLayoutForMode(False)
         If ChildForm IsNot Nothing Then
-            If Not CalibrationData.ActiveWindowProvider.IsMetroStyle Then
+            If Not ActiveWindowProvider.IsMetroStyle Then
                 ' Handlers are added on every call. Calling this twice subscribes twice.
                 AddHandler CType(ChildForm, ChildForm_NATIVE).ResizeBegin, AddressOf OnActivated
                 AddHandler CType(ChildForm, ChildForm_NATIVE).Move, AddressOf OnHostResized
@@ -96,7 +96,7 @@ Partial Friend Class DisplayController
     Public Property Shown As Boolean
         Get
             If ChildForm IsNot Nothing Then
-                If Not CalibrationData.ActiveWindowProvider.IsMetroStyle Then
+                If Not ActiveWindowProvider.IsMetroStyle Then
                     Return CType(ChildForm, ChildForm_NATIVE).Visible
                 Else
                     Return CType(ChildForm, ChildForm_METRO).Visible
@@ -110,7 +110,7 @@ Partial Friend Class DisplayController
         End Get
         Set(ByVal value As Boolean)
             If ChildForm IsNot Nothing Then
-                If Not CalibrationData.ActiveWindowProvider.IsMetroStyle Then
+                If Not ActiveWindowProvider.IsMetroStyle Then
                     CType(ChildForm, ChildForm_NATIVE).Visible = value
                     If value Then CType(ChildForm, ChildForm_NATIVE).BringToFront()
                 Else
@@ -127,7 +127,7 @@ Partial Friend Class DisplayController
     Public Property ContentEnabled As Boolean
         Get
             If ChildForm IsNot Nothing Then
-                If Not CalibrationData.ActiveWindowProvider.IsMetroStyle Then
+                If Not ActiveWindowProvider.IsMetroStyle Then
                     Return CType(ChildForm, ChildForm_NATIVE).Enabled
                 Else
                     Return CType(ChildForm, ChildForm_METRO).Enabled
@@ -141,7 +141,7 @@ Partial Friend Class DisplayController
         End Get
         Set(ByVal value As Boolean)
             If ChildForm IsNot Nothing Then
-                If Not CalibrationData.ActiveWindowProvider.IsMetroStyle Then
+                If Not ActiveWindowProvider.IsMetroStyle Then
                     CType(ChildForm, ChildForm_NATIVE).Enabled = value
                 Else
                     CType(ChildForm, ChildForm_METRO).Enabled = value
@@ -154,7 +154,7 @@ Partial Friend Class DisplayController
 
     Public Sub CloseWindow()
         If ChildForm IsNot Nothing Then
-            If Not CalibrationData.ActiveWindowProvider.IsMetroStyle Then
+            If Not ActiveWindowProvider.IsMetroStyle Then
                 CType(ChildForm, ChildForm_NATIVE).Close()
             Else
                 CType(ChildForm, ChildForm_METRO).Close()
@@ -206,7 +206,7 @@ Partial Friend Class DisplayController
             RemoveHandler ContentPanel.KeyDown, AddressOf HandleKeyDown
             RemoveHandler ContentPanel.KeyUp, AddressOf HandleKeyUp
             RemoveHandler ContentPanel.MouseHover, AddressOf HandleCalibrationMode
-            If Not CalibrationData.ActiveWindowProvider.IsMetroStyle Then
+            If Not ActiveWindowProvider.IsMetroStyle Then
                 RemoveHandler CType(ChildForm, ChildForm_NATIVE).KeyUp, AddressOf HandleKeyUp
                 RemoveHandler CType(ChildForm, ChildForm_NATIVE).KeyDown, AddressOf HandleKeyDown
                 RemoveHandler CType(ChildForm, ChildForm_NATIVE).ResizeBegin, AddressOf OnActivated
@@ -288,7 +288,7 @@ Partial Friend Class DisplayController
 
     Public Sub ApplyIcon()
         If ChildForm IsNot Nothing Then
-            If Not CalibrationData.ActiveWindowProvider.IsMetroStyle Then
+            If Not ActiveWindowProvider.IsMetroStyle Then
                 ' The icon goes to the form held in AppContext.ChildForms at FormIndex, not to
                 ' ChildForm itself.
                 CType(AppContext.AppContext.ChildForms(FormIndex), ChildForm_NATIVE).Icon = WindowIcon

@@ -73,7 +73,7 @@ Partial Friend Class DisplayController
             End If
         Next
 
-        If CalibrationData.ActiveWindowProvider.IsMetroStyle Then
+        If ActiveWindowProvider.IsMetroStyle Then
             ' The extra pixels allow for the window frame. For example, a required Right of 600
             ' gives a width of 616, and a Bottom of 400 gives a height of 438 plus the status bar
             ' height.

@@ -496,9 +496,9 @@ Partial Friend Class DisplayController
                 'solo nel caso in cui la finestra sia vuota si potrà agire dal contest per creare nuove scale 
                 If MelriZaCommonModule.FormStates(FormIndex).QuantitaOggettiFinestra = 0 Then
 
-                    ContentPanel.ContextMS.Items("WINEDITOR_POPUP_CALIBRATIONCURVE").Visible = CalibrationData.ActiveWindowProvider.CurveEditingEnabled
+                    ContentPanel.ContextMS.Items("WINEDITOR_POPUP_CALIBRATIONCURVE").Visible = ActiveWindowProvider.CurveEditingEnabled
 
-                    ContentPanel.ContextMS.Items("WINEDITOR_POPUP_CALIBRATIONMAP").Visible = CalibrationData.ActiveWindowProvider.CurveEditingEnabled
+                    ContentPanel.ContextMS.Items("WINEDITOR_POPUP_CALIBRATIONMAP").Visible = ActiveWindowProvider.CurveEditingEnabled
 
                     ContentPanel.ContextMS.Items("WINEDITOR_POPUP_CALIBRATIONVALUE").Visible = True
                     ContentPanel.ContextMS.Items("WINEDITOR_POPUP_SEPARATOR_ADD").Visible = True

@@ -413,7 +413,7 @@ Partial Friend Class DisplayController
             ' carries the background folder in brackets for the message.
             Dim objrepname(-1) As String
             If Not ChildForm Is Nothing Then
-                If Not CalibrationData.ActiveWindowProvider.IsLoadedDisplayResidentInDbInternal Then
+                If Not ActiveWindowProvider.IsLoadedDisplayResidentInDbInternal Then
                     ReDim objrepname(0)
                     objrepname(0) = " (" & _backgroundFolder & ")"
                 Else

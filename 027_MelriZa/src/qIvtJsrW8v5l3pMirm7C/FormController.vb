@@ -97,7 +97,7 @@ Friend Module FormController
         If MelriZaCommonModule.FormStates(gs_index).Modifica_Abilitata = False Then
             MelriZaCommonModule.ItemControllers(gs_index).ToggleEditMode()
         End If
-        WuHclxrwps53ID5blxbR.ActiveWindowProvider.SelectWindow(gs_index)
+        ActiveWindowProvider.SelectWindow(gs_index)
         MelriZaCommonModule.ItemControllers(gs_index).ShowMoveHandle(False)
         MelriZaCommonModule.IsFormPending = True
         AppContext.AppContext.PropertyController = New frmProperties

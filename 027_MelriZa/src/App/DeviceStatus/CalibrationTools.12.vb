@@ -561,8 +561,8 @@ Partial Module CalibrationTools
                     If IsNothing(BackgroundControl.BackgroundImage) = False Then
                         BackgroundControl.BackgroundImage = Nothing
                     End If
-                    If WuHclxrwps53ID5blxbR.ActiveWindowProvider.BackGroundImageSaveComeCorrenteFilePath() <> "" Then
-                        Dim CurrTab As UserControlTabContainer = FindPageByKey(WuHclxrwps53ID5blxbR.ActiveWindowProvider.BackGroundImageSaveComeCorrenteFilePath())
+                    If ActiveWindowProvider.BackGroundImageSaveComeCorrenteFilePath() <> "" Then
+                        Dim CurrTab As UserControlTabContainer = FindPageByKey(ActiveWindowProvider.BackGroundImageSaveComeCorrenteFilePath())
                         If CurrTab IsNot Nothing Then
                             CurrTab.AttivaDocumentiTabbati()
                         End If

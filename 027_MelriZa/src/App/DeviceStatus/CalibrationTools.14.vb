@@ -103,8 +103,8 @@ Partial Module CalibrationTools
 	Public Sub ConfirmPendingChanges(ByVal pageIndex As Integer)
 
 		DisplayWorkspace.WorkspaceModule.BuildExportWorkspace()
-		CalibrationData.ActiveWindowProvider.ResetActiveWindow()
-		CalibrationData.ActiveWindowProvider.SetSelectionActive(False)
+		ActiveWindowProvider.ResetActiveWindow()
+		ActiveWindowProvider.SetSelectionActive(False)
 		ResetCalibrationStateIfInactive()
 		UpdateCommandVisibility()
 
@@ -162,8 +162,8 @@ Partial Module CalibrationTools
 		devicePath = devicePath.ToUpper()
 		devicePath = System.IO.Path.GetDirectoryName(devicePath) & "\" & System.IO.Path.GetFileNameWithoutExtension(devicePath)
 
-		If devicePath.StartsWith(CalibrationData.ActiveWindowProvider.GetProjectRootPath().ToUpper()) And devicePath.Length > CalibrationData.ActiveWindowProvider.GetProjectRootPath().Length Then
-			devicePath = devicePath.Substring(CalibrationData.ActiveWindowProvider.GetProjectRootPath().Length, devicePath.Length - CalibrationData.ActiveWindowProvider.GetProjectRootPath().Length)
+		If devicePath.StartsWith(ActiveWindowProvider.GetProjectRootPath().ToUpper()) And devicePath.Length > ActiveWindowProvider.GetProjectRootPath().Length Then
+			devicePath = devicePath.Substring(ActiveWindowProvider.GetProjectRootPath().Length, devicePath.Length - ActiveWindowProvider.GetProjectRootPath().Length)
 			devicePath = devicePath.Trim(New Char() {"\"c})
 			StringModule.SostituisciStringa(devicePath, ".SUS", "")
 			Dim winFolder As String = System.IO.Path.GetFileNameWithoutExtension(devicePath) & ".WIN"

@@ -19,7 +19,7 @@ Partial Module CalibrationTools
         If Not System.IO.File.Exists(databasePath) Then
             ' A failed template copy ends the export silently: no password is set and
             ' loggingUnchanged is left as the caller passed it.
-            If Not CalibrationData.ActiveWindowProvider.CreateDatabaseFromTemplate(AppContext.AppContext.EmptyWindowDatabaseFile, databasePath, True) Then Return
+            If Not ActiveWindowProvider.CreateDatabaseFromTemplate(AppContext.AppContext.EmptyWindowDatabaseFile, databasePath, True) Then Return
         End If
 
         Dim attuale As Integer

@@ -111,14 +111,14 @@ Partial Module CalibrationTools
         '
         ' Chiude lo stato della finestra attiva
         '
-        If CalibrationData.ActiveWindowProvider.CurrentWindow IsNot Nothing Then
-            CalibrationData.ActiveWindowProvider.SaveCurrentWindow()
-            CalibrationData.ActiveWindowProvider.SetCurrentWindowEnabled(False)
+        If ActiveWindowProvider.CurrentWindow IsNot Nothing Then
+            ActiveWindowProvider.SaveCurrentWindow()
+            ActiveWindowProvider.SetCurrentWindowEnabled(False)
         End If
 
         ' Exits with -1 before the cursor and global flags are changed, so nothing needs
         ' restoring.
-        If Not CalibrationData.ActiveWindowProvider.CanOpenWindow Then Exit Function
+        If Not ActiveWindowProvider.CanOpenWindow Then Exit Function
 
         ' From here on the path is upper case. The loaded check, DatabaseName and SetDatabasePath
         ' all see the same form, so paths differing only in case are treated alike.
@@ -128,7 +128,7 @@ Partial Module CalibrationTools
         ' Controlla gia' se win e' aperta
         '
         If IsDatabaseFileLoaded(fullPath) Then
-            CalibrationData.ActiveWindowProvider.ActivateWindow(filenome)
+            ActiveWindowProvider.ActivateWindow(filenome)
             Exit Function
         End If
 
