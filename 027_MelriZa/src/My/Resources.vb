@@ -45,7 +45,7 @@ Namespace My.Resources
         Friend ReadOnly Property chiave As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property chronoreload As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property colori As System.Drawing.Bitmap = Nothing
-        Friend ReadOnly Property crono As System.Drawing.Bitmap = Nothing
+        Friend ReadOnly Property crono As System.Drawing.Icon = Nothing
         Friend ReadOnly Property disable As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property disabledQ As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property dynamicchange16 As System.Drawing.Bitmap = Nothing
@@ -55,7 +55,7 @@ Namespace My.Resources
         Friend ReadOnly Property follow16 As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property forogrammi As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property forogrammiATTIVO As System.Drawing.Bitmap = Nothing
-        Friend ReadOnly Property fotogrammi As System.Drawing.Bitmap = Nothing
+        Friend ReadOnly Property fotogrammi As System.Drawing.Icon = Nothing
         Friend ReadOnly Property fotogrammi2 As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property fotogrammiATTIVO2 As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property g3d_gr2 As System.Drawing.Bitmap = Nothing
