@@ -442,7 +442,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         ' The back colour is applied after InizializzaToolstrip, because that routine clears and
         ' recreates every item.
         For i = 0 To ToolStripVettore.Items.Count - 1
-            ToolStripVettore.Items(i).BackColor = MenuItemChecks.ButtonPanelColor
+            ToolStripVettore.Items(i).BackColor = DSCM_Module.noItemSelColor
         Next
         ApplyGridFont()
         AppContext.AppContext.ClearMatrixUpdateRequest()
@@ -571,9 +571,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
         ToolStripVettore.Items("BUTTON201").Image = My.Resources.follow16
         ' BUTTON201 is marked inactive when PreviousIndex is 0.
         If MelriZaCommonModule.PreviousIndex = 0 Then
-            MenuItemChecks.MarkInactive(ToolStripVettore.Items("BUTTON201"))
+            DSCM_Module.desel01(ToolStripVettore.Items("BUTTON201"))
         Else
-            MenuItemChecks.MarkActive(ToolStripVettore.Items("BUTTON201"))
+            DSCM_Module.sel01(ToolStripVettore.Items("BUTTON201"))
         End If
 
         currecoId = 21

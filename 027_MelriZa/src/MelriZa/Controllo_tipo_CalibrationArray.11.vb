@@ -504,25 +504,25 @@ Partial Public Class Controllo_tipo_CalibrationArray
         If Not EventsHandling Then Exit Sub
 
         selectedItem = MenuStrip2d.Items("BUTTON16")
-        If MenuItemChecks.IsItemChecked(selectedItem) Then
+        If DSCM_Module.isSel(selectedItem) Then
             selectedItem = MenuStrip2d.Items("BUTTON16")
             ToolbarCommands.ToolbarItemCommands.ExecuteItem(selectedItem)
             Exit Sub
         End If
         selectedItem = MenuStrip2d.Items("BUTTON17")
-        If MenuItemChecks.IsItemChecked(selectedItem) Then
+        If DSCM_Module.isSel(selectedItem) Then
             selectedItem = MenuStrip2d.Items("BUTTON16")
             ToolbarCommands.ToolbarItemCommands.ExecuteItem(selectedItem)
             Exit Sub
         End If
         selectedItem = MenuStrip2d.Items("BUTTON18")
-        If MenuItemChecks.IsItemChecked(selectedItem) Then
+        If DSCM_Module.isSel(selectedItem) Then
             selectedItem = MenuStrip2d.Items("BUTTON18")
             ToolbarCommands.ToolbarItemCommands.ExecuteItem(selectedItem)
             Exit Sub
         End If
         selectedItem = MenuStrip2d.Items("BUTTON19")
-        If MenuItemChecks.IsItemChecked(selectedItem) Then
+        If DSCM_Module.isSel(selectedItem) Then
             selectedItem = MenuStrip2d.Items("BUTTON18")
             ToolbarCommands.ToolbarItemCommands.ExecuteItem(selectedItem)
             Exit Sub

@@ -131,9 +131,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
         ' BUTTON201 is checked only when PreviousIndex is 0, which keeps the button in step with
         ' the new state.
         If PreviousIndex = 0 Then
-            MenuItemChecks.SetChecked(ToolStripVettore.Items("BUTTON201"))
+            DSCM_Module.sel01(ToolStripVettore.Items("BUTTON201"))
         Else
-            MenuItemChecks.SetUncheked(ToolStripVettore.Items("BUTTON201"))
+            DSCM_Module.desel01(ToolStripVettore.Items("BUTTON201"))
         End If
 
     End Sub
@@ -146,9 +146,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
     Public Sub SettaWorkingPointAlCaricamento()
 
         If PreviousIndex = 0 Then
-            MenuItemChecks.SetChecked(ToolStripVettore.Items("BUTTON201"))
+            DSCM_Module.sel01(ToolStripVettore.Items("BUTTON201"))
         Else
-            MenuItemChecks.SetUncheked(ToolStripVettore.Items("BUTTON201"))
+            DSCM_Module.desel01(ToolStripVettore.Items("BUTTON201"))
         End If
 
     End Sub

@@ -712,42 +712,42 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 SplitGridE2D.Visible = FormStates(_currentIndex).Base.Parola_Ok
 
                 If KeyCurWin.GridIsVisible Then
-                    MenuItemChecks.SetItemChecked(ToolStripVettore.Items("BUTTON10"))
+                    DSCM_Module.sel01(ToolStripVettore.Items("BUTTON10"))
                 Else
-                    MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON10"))
+                    DSCM_Module.desel01(ToolStripVettore.Items("BUTTON10"))
                 End If
 
                 ' Types 1, 2 and 3 check BUTTON11, BUTTON12 and BUTTON13 respectively, and 0
                 ' clears all three. Any other value leaves the checks as they are.
                 Select Case KeyCurWin.TwoDChartType
                     Case 0
-                        MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON11"))
-                        MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON13"))
-                        MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON12"))
+                        DSCM_Module.desel01(ToolStripVettore.Items("BUTTON11"))
+                        DSCM_Module.desel01(ToolStripVettore.Items("BUTTON13"))
+                        DSCM_Module.desel01(ToolStripVettore.Items("BUTTON12"))
                     Case 1
-                        MenuItemChecks.SetItemChecked(ToolStripVettore.Items("BUTTON11"))
-                        MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON13"))
-                        MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON12"))
+                        DSCM_Module.sel01(ToolStripVettore.Items("BUTTON11"))
+                        DSCM_Module.desel01(ToolStripVettore.Items("BUTTON13"))
+                        DSCM_Module.desel01(ToolStripVettore.Items("BUTTON12"))
                     Case 2
-                        MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON11"))
-                        MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON13"))
-                        MenuItemChecks.SetItemChecked(ToolStripVettore.Items("BUTTON12"))
+                        DSCM_Module.desel01(ToolStripVettore.Items("BUTTON11"))
+                        DSCM_Module.desel01(ToolStripVettore.Items("BUTTON13"))
+                        DSCM_Module.sel01(ToolStripVettore.Items("BUTTON12"))
                     Case 3
-                        MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON11"))
-                        MenuItemChecks.SetItemChecked(ToolStripVettore.Items("BUTTON13"))
-                        MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON12"))
+                        DSCM_Module.desel01(ToolStripVettore.Items("BUTTON11"))
+                        DSCM_Module.sel01(ToolStripVettore.Items("BUTTON13"))
+                        DSCM_Module.desel01(ToolStripVettore.Items("BUTTON12"))
                 End Select
 
                 If KeyCurWin.ThreeDChartIsVisible Then
-                    MenuItemChecks.SetItemChecked(ToolStripVettore.Items("BUTTON14"))
+                    DSCM_Module.sel01(ToolStripVettore.Items("BUTTON14"))
                 Else
-                    MenuItemChecks.SetItemUnchecked(ToolStripVettore.Items("BUTTON14"))
+                    DSCM_Module.desel01(ToolStripVettore.Items("BUTTON14"))
                 End If
 
                 If KeyCurWin.TwoDChartSingleCurve Then
-                    MenuItemChecks.SetItemChecked(MenuStrip2d.Items("BUTTON15"))
+                    DSCM_Module.sel01(MenuStrip2d.Items("BUTTON15"))
                 Else
-                    MenuItemChecks.SetItemUnchecked(MenuStrip2d.Items("BUTTON15"))
+                    DSCM_Module.desel01(MenuStrip2d.Items("BUTTON15"))
                 End If
 
                 oggetto_in_modifica_locale = CreaOggettoInModifica()

@@ -157,11 +157,11 @@ Partial Public Class Controllo_tipo_CalibrationArray
             MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannelGraph.InitAsChannel("", Nothing, "", False, False)
         End If
 
-        MenuItemChecks.DisattivaButton(ToolStripVettore.Items("BUTTON11"))
-        MenuItemChecks.DisattivaButton(ToolStripVettore.Items("BUTTON12"))
-        MenuItemChecks.DisattivaButton(ToolStripVettore.Items("BUTTON13"))
-        MenuItemChecks.DisattivaButton(ToolStripVettore.Items("BUTTON14"))
-        MenuItemChecks.AttivaButton(ToolStripVettore.Items("BUTTON10"))
+        DSCM_Module.desel01(ToolStripVettore.Items("BUTTON11"))
+        DSCM_Module.desel01(ToolStripVettore.Items("BUTTON12"))
+        DSCM_Module.desel01(ToolStripVettore.Items("BUTTON13"))
+        DSCM_Module.desel01(ToolStripVettore.Items("BUTTON14"))
+        DSCM_Module.sel01(ToolStripVettore.Items("BUTTON10"))
 
 
         Dim Editor_Dynamic_Point As String = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Editor_Dynamic_Edit_Point", "Enabled", False)

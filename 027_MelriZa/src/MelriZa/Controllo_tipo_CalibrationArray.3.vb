@@ -110,11 +110,11 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                 ' The chart type follows the first checked button in the order BUTTON11, BUTTON13,
                 ' BUTTON12. If none is checked, TwoDChartType is left as it was.
-                If MenuItemChecks.IsToolbarItemChecked(ToolStripVettore.Items.Item("BUTTON11")) Then
+                If DSCM_Module.isSel(ToolStripVettore.Items.Item("BUTTON11")) Then
                     dd.TwoDChartType = TwoDChartTypeEnum.Linear
-                ElseIf MenuItemChecks.IsToolbarItemChecked(ToolStripVettore.Items.Item("BUTTON13")) Then
+                ElseIf DSCM_Module.isSel(ToolStripVettore.Items.Item("BUTTON13")) Then
                     dd.TwoDChartType = TwoDChartTypeEnum.Bar
-                ElseIf MenuItemChecks.IsToolbarItemChecked(ToolStripVettore.Items.Item("BUTTON12")) Then
+                ElseIf DSCM_Module.isSel(ToolStripVettore.Items.Item("BUTTON12")) Then
                     dd.TwoDChartType = TwoDChartTypeEnum.PositionBar
                 End If
             End If
@@ -794,9 +794,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
         ' The flag and the check state of BUTTON20 are kept in step.
         animation_requested = b
         If b Then
-            MenuItemChecks.SetToolbarItemChecked(ToolStripVettore.Items.Item("BUTTON20"))
+            DSCM_Module.sel01(ToolStripVettore.Items.Item("BUTTON20"))
         Else
-            MenuItemChecks.SetToolbarItemUnchecked(ToolStripVettore.Items.Item("BUTTON20"))
+            DSCM_Module.desel01(ToolStripVettore.Items.Item("BUTTON20"))
         End If
     End Sub
 #End Region

@@ -384,7 +384,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                     ripristina_colore_ex_breakpoint_attivo_in_Grid()
 
-                    MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON20"))
+                    DSCM_Module.desel01(ToolStripVettore.Items("BUTTON20"))
 
                 Else
 
@@ -397,7 +397,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                     MelriZaCommonModule.FormStates(_currentIndex).Lastr_trovato = 0
                     MelriZaCommonModule.FormStates(_currentIndex).Lastc_trovato = 0
 
-                    MenuItemChecks.CheckItem(ToolStripVettore.Items("BUTTON20"))
+                    DSCM_Module.sel01(ToolStripVettore.Items("BUTTON20"))
 
                 End If
 
@@ -514,7 +514,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                 ' The menu check state is the source of truth. TwoDChartSingleCurve takes whatever
                 ' ToggleItemCheck returns after flipping it.
-                win_class.TwoDChartSingleCurve = MenuItemChecks.ToggleItemCheck(MenuStrip2d.Items("BUTTON15"))
+                win_class.TwoDChartSingleCurve = DSCM_Module.ToggleItemCheck(MenuStrip2d.Items("BUTTON15"))
                 configura_strip(False)
 
             Case "BUTTON18"

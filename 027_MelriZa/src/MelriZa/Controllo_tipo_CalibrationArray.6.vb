@@ -43,7 +43,7 @@ Namespace MelriZa
         ' lookup above throws, the flag is left as the caller passed it.
         erroreCaricamentoArray = Not Ricaricami()
         If erroreCaricamentoArray = False Then
-            If MenuItemChecks.IsItemChecked(ToolStripVettore.Items("BUTTON10")) Then
+            If DSCM_Module.isSel(ToolStripVettore.Items("BUTTON10")) Then
                 Grid_New.Visible = True
             Else
                 Grid_New.Visible = False
@@ -51,9 +51,9 @@ Namespace MelriZa
 
             ' The 2D mode is reopened only when its chart is hidden, using the type stored on the
             ' CtrlWinClass. With NoPlot nothing is toggled.
-            If MenuItemChecks.IsItemChecked(ToolStripVettore.Items("BUTTON11")) _
-                Or MenuItemChecks.IsItemChecked(ToolStripVettore.Items("BUTTON13")) _
-                Or MenuItemChecks.IsItemChecked(ToolStripVettore.Items("BUTTON12")) Then
+            If DSCM_Module.isSel(ToolStripVettore.Items("BUTTON11")) _
+                Or DSCM_Module.isSel(ToolStripVettore.Items("BUTTON13")) _
+                Or DSCM_Module.isSel(ToolStripVettore.Items("BUTTON12")) Then
                 If Is2dChartVisible() = False Then
                     If mycentralina.TwoDChartType = ChartType.PlotCurve Then
                         ToggleFirstChartMode()
@@ -67,7 +67,7 @@ Namespace MelriZa
                     configura_strip(False)
                 End If
 
-            ElseIf MenuItemChecks.IsItemChecked(ToolStripVettore.Items("BUTTON14")) Then
+            ElseIf DSCM_Module.isSel(ToolStripVettore.Items("BUTTON14")) Then
                 ' The 3D chart is redrawn in both branches; the toggle only runs first when the
                 ' view is hidden.
                 If GetVisualizzazione3d() = False Then
@@ -100,12 +100,12 @@ Namespace MelriZa
         ' and the chart stays. This happens whatever chart type is showing.
         If Is2dChartVisible() Then
             If Not IsGridVisible() Then
-                MenuItemChecks.CheckItem(ToolStripVettore.Items("BUTTON11"))
+                DSCM_Module.sel01(ToolStripVettore.Items("BUTTON11"))
                 Exit Sub
             End If
         Else
             If verifica_grafico_possibile() = False Then
-                MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON11"))
+                DSCM_Module.desel01(ToolStripVettore.Items("BUTTON11"))
                 Exit Sub
             End If
         End If
@@ -121,14 +121,14 @@ Namespace MelriZa
         ' Clicking the curve button while any 2D chart is visible hides it and resets the type to
         ' NoPlot. It does not switch to a curve.
         If Not Is2dChartVisible() Then
-            MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON12"))
-            MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON13"))
-            MenuItemChecks.CheckItem(ToolStripVettore.Items("BUTTON11"))
+            DSCM_Module.desel01(ToolStripVettore.Items("BUTTON12"))
+            DSCM_Module.desel01(ToolStripVettore.Items("BUTTON13"))
+            DSCM_Module.sel01(ToolStripVettore.Items("BUTTON11"))
             Set2dChartVisible(True)
             configura_strip(False)
             SetToolbarItemVisibility(Me.ToolStripVettore.Items("BUTTON10"), True)
         Else
-            MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON11"))
+            DSCM_Module.desel01(ToolStripVettore.Items("BUTTON11"))
             Set2dChartVisible(False)
             mycentralina.TwoDChartType = ChartType.NoPlot
             SetToolbarItemVisibility(Me.ToolStripVettore.Items("BUTTON10"), False)
@@ -159,26 +159,26 @@ Namespace MelriZa
         If Is2dChartVisible() Then
             If Not IsGridVisible() Then
                 If mycentralina.TwoDChartType = ChartType.PlotMultiAxis Then
-                    MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON13"))
+                    DSCM_Module.desel01(ToolStripVettore.Items("BUTTON13"))
                     Set2dChartVisible(False)
                 Else
-                    MenuItemChecks.CheckItem(ToolStripVettore.Items("BUTTON12"))
+                    DSCM_Module.sel01(ToolStripVettore.Items("BUTTON12"))
                     Exit Sub
                 End If
             Else
                 If mycentralina.TwoDChartType = ChartType.PlotMultiAxis Then
-                    MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON13"))
+                    DSCM_Module.desel01(ToolStripVettore.Items("BUTTON13"))
                     Set2dChartVisible(False)
                 End If
             End If
         Else
             If verifica_grafico_possibile() = False Then
-                MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON12"))
+                DSCM_Module.desel01(ToolStripVettore.Items("BUTTON12"))
                 Exit Sub
             End If
         End If
         ' Any 2D chart replaces the 3D view.
-        MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON14")) 'no 3d
+        DSCM_Module.desel01(ToolStripVettore.Items("BUTTON14")) 'no 3d
 
         Set3dChartVisible(False)
 
@@ -196,9 +196,9 @@ Namespace MelriZa
                     MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannel_BP1.Clone
             End If
             Set2dChartVisible(True)
-            MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON11"))
-            MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON13"))
-            MenuItemChecks.CheckItem(ToolStripVettore.Items("BUTTON12"))
+            DSCM_Module.desel01(ToolStripVettore.Items("BUTTON11"))
+            DSCM_Module.desel01(ToolStripVettore.Items("BUTTON13"))
+            DSCM_Module.sel01(ToolStripVettore.Items("BUTTON12"))
 
             MenuStrip2d.Items("BUTTON15").Visible = True
             configura_strip(False)
@@ -209,7 +209,7 @@ Namespace MelriZa
             MenuStrip2d.Items("BUTTON32").Visible = True
             SetToolbarItemVisibility(Me.ToolStripVettore.Items("BUTTON10"), True)
         Else
-            MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON12"))
+            DSCM_Module.desel01(ToolStripVettore.Items("BUTTON12"))
             Set2dChartVisible(False)
             MenuStrip2d.Items("BUTTON15").Visible = False
             MenuStrip2d.Items("BUTTON16").Visible = False
@@ -240,25 +240,25 @@ Namespace MelriZa
         If Is2dChartVisible() Then
             If Not IsGridVisible() Then
                 If mycentralina.TwoDChartType = ChartType.PlotIstogram Then
-                    MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON12"))
+                    DSCM_Module.desel01(ToolStripVettore.Items("BUTTON12"))
                     Set2dChartVisible(False)
                 Else
-                    MenuItemChecks.CheckItem(ToolStripVettore.Items("BUTTON13"))
+                    DSCM_Module.sel01(ToolStripVettore.Items("BUTTON13"))
                     Exit Sub
                 End If
             Else
                 If mycentralina.TwoDChartType = ChartType.PlotIstogram Then
-                    MenuItemChecks.CheckItem(ToolStripVettore.Items("BUTTON12"))
+                    DSCM_Module.sel01(ToolStripVettore.Items("BUTTON12"))
                     Set2dChartVisible(False)
                 End If
             End If
         Else
             If verifica_grafico_possibile() = False Then
-                MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON13"))
+                DSCM_Module.desel01(ToolStripVettore.Items("BUTTON13"))
                 Exit Sub
             End If
         End If
-        MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON14")) 'no 3d
+        DSCM_Module.desel01(ToolStripVettore.Items("BUTTON14")) 'no 3d
         Set3dChartVisible(False)
 
         If Not Is2dChartVisible() Or mycentralina.TwoDChartType <> ChartType.PlotMultiAxis Then
@@ -269,9 +269,9 @@ Namespace MelriZa
                     MelriZaCommonModule.FormStates(_currentIndex).ReferenceChannel_BP2.Clone
             End If
             Set2dChartVisible(True)
-            MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON11"))
-            MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON12"))
-            MenuItemChecks.CheckItem(ToolStripVettore.Items("BUTTON13"))
+            DSCM_Module.desel01(ToolStripVettore.Items("BUTTON11"))
+            DSCM_Module.desel01(ToolStripVettore.Items("BUTTON12"))
+            DSCM_Module.sel01(ToolStripVettore.Items("BUTTON13"))
             MenuStrip2d.Items("BUTTON15").Visible = True
             configura_strip(False)
             MenuStrip2d.Items("BUTTON16").Visible = True
@@ -281,7 +281,7 @@ Namespace MelriZa
             MenuStrip2d.Items("BUTTON32").Visible = True
             SetToolbarItemVisibility(Me.ToolStripVettore.Items("BUTTON10"), True)
         Else
-            MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON13"))
+            DSCM_Module.desel01(ToolStripVettore.Items("BUTTON13"))
             Set2dChartVisible(False)
             MenuStrip2d.Items("BUTTON15").Visible = False
             MenuStrip2d.Items("BUTTON16").Visible = False
@@ -311,9 +311,9 @@ Namespace MelriZa
         ' panel never ends up empty.
         If GetVisualizzazione3d() Then
             If IsGridVisible() = False And Is2dChartVisible() = False Then
-                MenuItemChecks.CheckItem(ToolStripVettore.Items("BUTTON14"))
+                DSCM_Module.sel01(ToolStripVettore.Items("BUTTON14"))
             Else
-                MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON14"))
+                DSCM_Module.desel01(ToolStripVettore.Items("BUTTON14"))
                 Set3dChartVisible(False)
                 SetToolbarItemVisibility(Me.ToolStripVettore.Items("BUTTON10"), False)
             End If
@@ -321,7 +321,7 @@ Namespace MelriZa
             ' 3D needs a table with more than one row and more than one column; otherwise the
             ' button is simply unchecked.
             If HasMultipleRowsAndColumns() = False Then
-                MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON14"))
+                DSCM_Module.desel01(ToolStripVettore.Items("BUTTON14"))
             Else
                 ' With AxisRight, the grid and the 3D view sit side by side; otherwise they are
                 ' stacked.
@@ -333,9 +333,9 @@ Namespace MelriZa
 
                 RegolaSplitteDistance3d()
 
-                MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON12"))
-                MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON13"))
-                MenuItemChecks.CheckItem(ToolStripVettore.Items("BUTTON14"))
+                DSCM_Module.desel01(ToolStripVettore.Items("BUTTON12"))
+                DSCM_Module.desel01(ToolStripVettore.Items("BUTTON13"))
+                DSCM_Module.sel01(ToolStripVettore.Items("BUTTON14"))
                 MenuStrip2d.Items("BUTTON15").Visible = False
                 MenuStrip2d.Items("BUTTON16").Visible = False
                 MenuStrip2d.Items("BUTTON17").Visible = False
@@ -386,11 +386,11 @@ Namespace MelriZa
         End Try
         ' When the grid is the only visible view, it stays checked and shown.
         If IsGridVisible() And Is2dChartVisible() = False And GetVisualizzazione3d() = False Then
-            MenuItemChecks.CheckItem(ToolStripVettore.Items("BUTTON10"))
+            DSCM_Module.sel01(ToolStripVettore.Items("BUTTON10"))
             mycentralina.GridIsVisible = True
         Else
             If IsGridVisible() Then
-                MenuItemChecks.UncheckItem(ToolStripVettore.Items("BUTTON10"))
+                DSCM_Module.desel01(ToolStripVettore.Items("BUTTON10"))
 
                 ripristina_colore_ex_breakpoint_attivo_in_Grid()
 
@@ -401,7 +401,7 @@ Namespace MelriZa
 
                 SetGridVisible(False)
             Else
-                MenuItemChecks.CheckItem(ToolStripVettore.Items("BUTTON10"))
+                DSCM_Module.sel01(ToolStripVettore.Items("BUTTON10"))
                 SetGridVisible(True)
                 ' A reshown grid may hold stale values, so the next refresh must rebuild it.
                 MelriZaCommonModule.FormStates(_currentIndex).MandatoryGridRefresh = True

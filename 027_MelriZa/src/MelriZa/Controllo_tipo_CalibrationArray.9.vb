@@ -104,7 +104,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 ' otherwise curves are columns and GetColumnCount is used. Each count has to match
                 ' what the matching drawing branch below creates.
                 If cr.TwoDChartType = 2 Then
-                    If MenuItemChecks.IsMenuItemChecked(MenuStrip2d.Items("BUTTON15")) Then
+                    If DSCM_Module.isSel(MenuStrip2d.Items("BUTTON15")) Then
                         If CType(newApplication, Nevron.Chart.NChart).Series.Count <> 2 + (GetRowCount() - 1) + 1 Then
                             soloRefreshCOloriECursore = False
                         End If
@@ -114,7 +114,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                         End If
                     End If
                 Else
-                    If MenuItemChecks.IsMenuItemChecked(MenuStrip2d.Items("BUTTON15")) Then
+                    If DSCM_Module.isSel(MenuStrip2d.Items("BUTTON15")) Then
                         If CType(newApplication, Nevron.Chart.NChart).Series.Count <> 2 + (GetColumnCount() - 1) + 1 Then
                             soloRefreshCOloriECursore = False
                         End If
@@ -516,7 +516,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                         ' The other curves are drawn solid in the inactive colour, skipping the
                         ' active one. On refresh they are addressed from index 2 in the same order
                         ' as the full build, so the loop order must stay the same in both paths.
-                        If MenuItemChecks.IsMenuItemChecked(MenuStrip2d.Items("BUTTON15")) Then
+                        If DSCM_Module.isSel(MenuStrip2d.Items("BUTTON15")) Then
 
                             ' Index 0 and 1 are the active curve and its defaults, so the other
                             ' curves start at 2.
@@ -667,7 +667,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                             Next
                         End If
 
-                        If MenuItemChecks.IsMenuItemChecked(MenuStrip2d.Items("BUTTON15")) Then
+                        If DSCM_Module.isSel(MenuStrip2d.Items("BUTTON15")) Then
                             Dim indice As Integer = 2
 
                             For t1 = 1 To GetColumnCount()

@@ -23,5 +23,15 @@ Module DSCM_Module ' small reusable module
         If b.BackColor = itemSelColor Then Return True Else Return False
     End Function
 
+    ''' <summary>Selects an unselected item and deselects a selected one; True when it is now selected.</summary>
+    Public Function ToggleItemCheck(ByRef b As ToolStripItem) As Boolean
+        If isSel(b) Then
+            desel01(b)
+            Return False
+        End If
+        sel01(b)
+        Return True
+    End Function
+
 End Module
 End Namespace
