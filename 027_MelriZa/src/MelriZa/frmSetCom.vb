@@ -137,7 +137,7 @@ Public Class frmSetCom
         AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("ASAPSerialPortAddress", New JalroTec(MelriZaCommonModule.AsapComPort.ToString))
         AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("ASAPSerialPortBaudRate", New JalroTec(MelriZaCommonModule.AsapBaudRate.ToString))
         MelriZaCommonModule.LearnEnabled = BoolToInt01(learnEnable.Checked)
-        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "Learn", "Enabled", MelriZaCommonModule.LearnEnabled, False, False)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Learn", "Enabled", MelriZaCommonModule.LearnEnabled, False, False)
         RuntimeOptions.LOG_SAVE_CUSTOM = CustomLogSaveCheck.Checked
         RuntimeOptions.CancellaChannelsTagNotInRecording = RemoveDuplicateChannelsFromRecordingCheck.Checked
         If RuntimeOptions.LOG_SAVE_CUSTOM Then
@@ -154,54 +154,54 @@ Public Class frmSetCom
         If RuntimeOptions.ASYNC_ENA Then AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("Async", New JalroTec(Boolean.TrueString)) Else AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("Async", New JalroTec(Boolean.FalseString))
 
         MelriZaCommonModule.DisplayPreviewEnable = BoolToInt01(DisplayPreviewEnable.Checked)
-        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DisplayPreviewImage", "Enabled", MelriZaCommonModule.DisplayPreviewEnable, False, False)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "DisplayPreviewImage", "Enabled", MelriZaCommonModule.DisplayPreviewEnable, False, False)
         MelriZaCommonModule.DockedTabsEnabled = BoolToInt01(ActivateDockedTabs.Checked)
-        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DockedTabs", "Enabled", MelriZaCommonModule.DockedTabsEnabled, False, False)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "DockedTabs", "Enabled", MelriZaCommonModule.DockedTabsEnabled, False, False)
         DockManager.RefreshDockedTabs()
         ' Settings inside an If block are saved, and their refresh routines called, only when the
         ' value differs from AppData. The options outside such blocks are saved on every OK.
         If MelriZaCommonModule.EditorShowAllBP <> (BoolToInt01(showAllBpCheck.Checked)) Then
             MelriZaCommonModule.EditorShowAllBP = (BoolToInt01(showAllBpCheck.Checked))
-            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "EditorShowAllBP", "Enabled", MelriZaCommonModule.EditorShowAllBP, False, False)
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "EditorShowAllBP", "Enabled", MelriZaCommonModule.EditorShowAllBP, False, False)
             formUI.RefreshBreakpoints()
             EditorManager.RefreshShowAllBP()
         End If
 
         If MelriZaCommonModule.EditorDynamicEditPoint <> (BoolToInt01(IlPuntoDiModificaSegueIlPuntoDiLavoro.Checked)) Then
             MelriZaCommonModule.EditorDynamicEditPoint = (BoolToInt01(IlPuntoDiModificaSegueIlPuntoDiLavoro.Checked))
-            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "Editor_Dynamic_Edit_Point", "Enabled", MelriZaCommonModule.EditorDynamicEditPoint, False, False)
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Editor_Dynamic_Edit_Point", "Enabled", MelriZaCommonModule.EditorDynamicEditPoint, False, False)
             EditorManager.RefreshDynamicEditPoint()
         End If
 
         If MelriZaCommonModule.ConfirmChangesOnline <> (BoolToInt01(F8online.Checked)) Then
             MelriZaCommonModule.ConfirmChangesOnline = (BoolToInt01(F8online.Checked))
-            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ConfirmCalibrationArrayChange_Online", "Enabled", MelriZaCommonModule.ConfirmChangesOnline, False, False)
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "ConfirmCalibrationArrayChange_Online", "Enabled", MelriZaCommonModule.ConfirmChangesOnline, False, False)
             EditorManager.RefreshConfirmMode()
             formUI.UpdateCalibrationConfirmMode()
         End If
         If MelriZaCommonModule.ConfirmChangesOffline <> (BoolToInt01(F8offline.Checked)) Then
             MelriZaCommonModule.ConfirmChangesOffline = (BoolToInt01(F8offline.Checked))
-            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ConfirmCalibrationArrayChange_Offline", "Enabled", MelriZaCommonModule.ConfirmChangesOffline, False, False)
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "ConfirmCalibrationArrayChange_Offline", "Enabled", MelriZaCommonModule.ConfirmChangesOffline, False, False)
             EditorManager.RefreshConfirmMode()
             formUI.UpdateCalibrationConfirmMode()
         End If
         If MelriZaCommonModule.ValueSliderEnabled <> (BoolToInt01(ValueSliderEnable.Checked)) Then
             MelriZaCommonModule.ValueSliderEnabled = (BoolToInt01(ValueSliderEnable.Checked))
-            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ValueSlider", "Enabled", MelriZaCommonModule.ValueSliderEnabled, False, False)
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "ValueSlider", "Enabled", MelriZaCommonModule.ValueSliderEnabled, False, False)
         End If
         If MaxModPerc.Value <> MelriZaCommonModule.SliderValueMaxChangeStep Then
             MelriZaCommonModule.SliderValueMaxChangeStep = MaxModPerc.Value
-            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "SliderValueMaxChangeStep", "Value", MelriZaCommonModule.SliderValueMaxChangeStep, False, False)
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "SliderValueMaxChangeStep", "Value", MelriZaCommonModule.SliderValueMaxChangeStep, False, False)
         End If
         If MelriZaCommonModule.ImmediateValueChanges <> (BoolToInt01(MOUSE_OR_SLIDER_DRIVEN_CHANGES_IN_THE_EDIT_BOX_ARE_IMMEDIATELY_APPLIED.Checked)) Then
             MelriZaCommonModule.ImmediateValueChanges = (BoolToInt01(MOUSE_OR_SLIDER_DRIVEN_CHANGES_IN_THE_EDIT_BOX_ARE_IMMEDIATELY_APPLIED.Checked))
-            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "MouseOrSliderDrivenChangesToAValueInTheEditBoxAreAppliedImmediately", "Enabled", MelriZaCommonModule.ImmediateValueChanges, False, False)
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "MouseOrSliderDrivenChangesToAValueInTheEditBoxAreAppliedImmediately", "Enabled", MelriZaCommonModule.ImmediateValueChanges, False, False)
         End If
 
         MelriZaCommonModule.QuickPropertyAccessEnabled = BoolToInt01(QuickPropertyAccess.Checked)
-        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "QuickPropertyAccess", "Enabled", MelriZaCommonModule.QuickPropertyAccessEnabled, False, False)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "QuickPropertyAccess", "Enabled", MelriZaCommonModule.QuickPropertyAccessEnabled, False, False)
         MelriZaCommonModule.DefaultDatabaseSynchronizationMode = BoolToInt01(DefaultDbAlignment.Checked)
-        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DefaultDatabaseSynchronizationMode", "Enabled", MelriZaCommonModule.DefaultDatabaseSynchronizationMode, False, False)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "DefaultDatabaseSynchronizationMode", "Enabled", MelriZaCommonModule.DefaultDatabaseSynchronizationMode, False, False)
         ' Val gives 0 for text that is not a number. Empty or invalid text therefore falls back to
         ' 150, as does anything above 500: "0" or "abc" saves 150, while "300" saves 300.
         prevval = Val(DisplayPreviewImageMaxSize.Text)
@@ -213,9 +213,9 @@ Public Class frmSetCom
         End If
 
         ' Str(150) is " 150", and Trim stores "150".
-        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DisplayPreviewImage", "MaxSize", Trim(Str(MelriZaCommonModule.DisplayPreviewImageMaxSize)), False, False)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "DisplayPreviewImage", "MaxSize", Trim(Str(MelriZaCommonModule.DisplayPreviewImageMaxSize)), False, False)
         MelriZaCommonModule.DisablePotAfterStore = BoolToInt01(PotOffAfterStore.Checked)
-        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "DisablePotAfterStore", "Enabled", MelriZaCommonModule.DisablePotAfterStore, False, False)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "DisablePotAfterStore", "Enabled", MelriZaCommonModule.DisablePotAfterStore, False, False)
 
         MelriZaCommonModule.SerialPortsEnable = EnableSerialPorts.Checked
         If MelriZaCommonModule.SerialPortsEnable Then
@@ -226,30 +226,30 @@ Public Class frmSetCom
 
         ' 1 stores TCP and 0 stores serial, the same mapping the load code uses to check the radio
         ' buttons.
-        AppConfig.ExternalKnobsType = BoolToInt01(tcptype.Checked)
+        KnobController.ConnectionMode = BoolToInt01(tcptype.Checked)
 
-        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ExternalKnobs", "Type", AppConfig.ExternalKnobsType, False, False)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "ExternalKnobs", "Type", KnobController.ConnectionMode, False, False)
 
 
         Try
             ' CInt throws for numbers outside the Integer range, such as "99999999999", and the
             ' port then falls back to 2020.
-            AppConfig.ExternalKnobsPort = CInt(Val(TCPPORT.Text))
+            KnobController.TcpPort = CInt(Val(TCPPORT.Text))
         Catch expE As Exception
             SuperDebugPrint(expE.Message)
-            AppConfig.ExternalKnobsPort = 2020
+            KnobController.TcpPort = 2020
         End Try
 
         ' Ports outside 1024–49151, the registered port range, also fall back to 2020. For
         ' example, "80" or an empty box (Val 0) becomes 2020, and "5000" is kept.
-        If AppConfig.ExternalKnobsPort < 1024 Or AppConfig.ExternalKnobsPort > 49151 Then AppConfig.ExternalKnobsPort = 2020
-        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "ExternalKnobs", "Port", AppConfig.ExternalKnobsPort, False, False)
+        If KnobController.TcpPort < 1024 Or KnobController.TcpPort > 49151 Then KnobController.TcpPort = 2020
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "ExternalKnobs", "Port", KnobController.TcpPort, False, False)
 
         ' A new column count rebuilds, in every window, the controls that are CtrlAggiornabile
         ' with tipo 6. Other controls are left as they are.
         If MelriZaCommonModule.PotSideGridColumns <> PotSideGridColumnCount.Value Then
             MelriZaCommonModule.PotSideGridColumns = PotSideGridColumnCount.Value
-            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, SettingsKeyProvider.CurrentKey, "Pot", "SideGridColumnCount", MelriZaCommonModule.PotSideGridColumns, False, False)
+            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Pot", "SideGridColumnCount", MelriZaCommonModule.PotSideGridColumns, False, False)
             'Rigeneriamo gli strumenti
             For Each columns1 As Dictionary(Of Integer, TalvaLor.CtrlWinClass) In MelriZaCommonModule.ControlCache.Values
                 For Each ee5 As TalvaLor.CtrlWinClass In columns1.Values
@@ -318,7 +318,7 @@ Public Class frmSetCom
         If MelriZaCommonModule.DisplayPreviewEnable <> 0 And MelriZaCommonModule.DisplayPreviewEnable <> 1 Then MelriZaCommonModule.DisplayPreviewEnable = 0
         If MelriZaCommonModule.DockedTabsEnabled <> 0 And MelriZaCommonModule.DockedTabsEnabled <> 1 Then MelriZaCommonModule.DockedTabsEnabled = 0
         If MelriZaCommonModule.DisablePotAfterStore <> 0 And MelriZaCommonModule.DisablePotAfterStore <> 1 Then MelriZaCommonModule.DisablePotAfterStore = 0
-        If AppConfig.ExternalKnobsType <> 0 And AppConfig.ExternalKnobsType <> 1 Then AppConfig.ExternalKnobsType = 0
+        If KnobController.ConnectionMode <> 0 And KnobController.ConnectionMode <> 1 Then KnobController.ConnectionMode = 0
         If MelriZaCommonModule.EditorShowAllBP <> 0 And MelriZaCommonModule.EditorShowAllBP <> 1 Then MelriZaCommonModule.EditorShowAllBP = 0
 
         PotSideGridColumnCount.Value = MelriZaCommonModule.PotSideGridColumns
@@ -331,10 +331,10 @@ Public Class frmSetCom
         DisplayPreviewImageMaxSize.Text = Trim(Str(MelriZaCommonModule.DisplayPreviewImageMaxSize))
         PotOffAfterStore.Checked = (MelriZaCommonModule.DisablePotAfterStore <> 0)
         EnableSerialPorts.Checked = MelriZaCommonModule.SerialPortsEnable
-        serialcomtype.Checked = (AppConfig.ExternalKnobsType = 0)
-        tcptype.Checked = (AppConfig.ExternalKnobsType = 1)
+        serialcomtype.Checked = (KnobController.ConnectionMode = 0)
+        tcptype.Checked = (KnobController.ConnectionMode = 1)
 
-        TCPPORT.Text = CStr(AppConfig.ExternalKnobsPort)
+        TCPPORT.Text = CStr(KnobController.TcpPort)
         showAllBpCheck.Checked = (MelriZaCommonModule.EditorShowAllBP = 1)
         F8offline.Checked = (MelriZaCommonModule.ConfirmChangesOffline = 1)
         F8online.Checked = (MelriZaCommonModule.ConfirmChangesOnline = 1)

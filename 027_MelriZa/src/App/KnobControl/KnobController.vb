@@ -101,7 +101,7 @@ Module KnobController
                 KnobHost.StartConnection()
             Else
                 ' Str puts a leading space on positive numbers, hence Trim. Index 0 gives "COM1".
-                Dim stringaPorta As String = "COM" & Trim(Str(ComPortIndex + 1))
+                Dim stringaPorta As String = "COM" & Trim(Str(MelriZaCommonModule.ComPort + 1))
 
                 If My.Computer.Ports.SerialPortNames.Contains(stringaPorta) Then
 
@@ -198,7 +198,7 @@ ErrorHandler:
 
                 End If
 
-                AppContext.AppContext.MainForm.SBL_COMUNICAZIONE_POT.Text = "COM:" & Trim(Str(ComPortIndex + 1)) & " (" & pot & ")"
+                AppContext.AppContext.MainForm.SBL_COMUNICAZIONE_POT.Text = "COM:" & Trim(Str(MelriZaCommonModule.ComPort + 1)) & " (" & pot & ")"
 
             End If
             AppContext.AppContext.MainForm.SBL_COMUNICAZIONE_POT.Visible = True
@@ -1166,8 +1166,8 @@ ErrorHandler:
 
         End If
 
-        If AppContext.AppContext.MainForm.GetKnobPort().PortName <> "COM" & Trim(Str(ComPortIndex + 1)) Then
-            AppContext.AppContext.MainForm.GetKnobPort().PortName = "COM" & Trim(Str(ComPortIndex + 1))
+        If AppContext.AppContext.MainForm.GetKnobPort().PortName <> "COM" & Trim(Str(MelriZaCommonModule.ComPort + 1)) Then
+            AppContext.AppContext.MainForm.GetKnobPort().PortName = "COM" & Trim(Str(MelriZaCommonModule.ComPort + 1))
         End If
 
     End Sub
