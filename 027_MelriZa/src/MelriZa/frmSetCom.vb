@@ -226,24 +226,24 @@ Public Class frmSetCom
 
         ' 1 stores TCP and 0 stores serial, the same mapping the load code uses to check the radio
         ' buttons.
-        KnobController.ConnectionMode = BoolToInt01(tcptype.Checked)
+        App.KnobControl.KnobController.ConnectionMode = BoolToInt01(tcptype.Checked)
 
-        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "ExternalKnobs", "Type", KnobController.ConnectionMode, False, False)
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "ExternalKnobs", "Type", App.KnobControl.KnobController.ConnectionMode, False, False)
 
 
         Try
             ' CInt throws for numbers outside the Integer range, such as "99999999999", and the
             ' port then falls back to 2020.
-            KnobController.TcpPort = CInt(Val(TCPPORT.Text))
+            App.KnobControl.KnobController.TcpPort = CInt(Val(TCPPORT.Text))
         Catch expE As Exception
             SuperDebugPrint(expE.Message)
-            KnobController.TcpPort = 2020
+            App.KnobControl.KnobController.TcpPort = 2020
         End Try
 
         ' Ports outside 1024–49151, the registered port range, also fall back to 2020. For
         ' example, "80" or an empty box (Val 0) becomes 2020, and "5000" is kept.
-        If KnobController.TcpPort < 1024 Or KnobController.TcpPort > 49151 Then KnobController.TcpPort = 2020
-        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "ExternalKnobs", "Port", KnobController.TcpPort, False, False)
+        If App.KnobControl.KnobController.TcpPort < 1024 Or App.KnobControl.KnobController.TcpPort > 49151 Then App.KnobControl.KnobController.TcpPort = 2020
+        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "ExternalKnobs", "Port", App.KnobControl.KnobController.TcpPort, False, False)
 
         ' A new column count rebuilds, in every window, the controls that are CtrlAggiornabile
         ' with tipo 6. Other controls are left as they are.
@@ -318,7 +318,7 @@ Public Class frmSetCom
         If MelriZaCommonModule.DisplayPreviewEnable <> 0 And MelriZaCommonModule.DisplayPreviewEnable <> 1 Then MelriZaCommonModule.DisplayPreviewEnable = 0
         If MelriZaCommonModule.DockedTabsEnabled <> 0 And MelriZaCommonModule.DockedTabsEnabled <> 1 Then MelriZaCommonModule.DockedTabsEnabled = 0
         If MelriZaCommonModule.DisablePotAfterStore <> 0 And MelriZaCommonModule.DisablePotAfterStore <> 1 Then MelriZaCommonModule.DisablePotAfterStore = 0
-        If KnobController.ConnectionMode <> 0 And KnobController.ConnectionMode <> 1 Then KnobController.ConnectionMode = 0
+        If App.KnobControl.KnobController.ConnectionMode <> 0 And App.KnobControl.KnobController.ConnectionMode <> 1 Then App.KnobControl.KnobController.ConnectionMode = 0
         If MelriZaCommonModule.EditorShowAllBP <> 0 And MelriZaCommonModule.EditorShowAllBP <> 1 Then MelriZaCommonModule.EditorShowAllBP = 0
 
         PotSideGridColumnCount.Value = MelriZaCommonModule.PotSideGridColumns
@@ -331,10 +331,10 @@ Public Class frmSetCom
         DisplayPreviewImageMaxSize.Text = Trim(Str(MelriZaCommonModule.DisplayPreviewImageMaxSize))
         PotOffAfterStore.Checked = (MelriZaCommonModule.DisablePotAfterStore <> 0)
         EnableSerialPorts.Checked = MelriZaCommonModule.SerialPortsEnable
-        serialcomtype.Checked = (KnobController.ConnectionMode = 0)
-        tcptype.Checked = (KnobController.ConnectionMode = 1)
+        serialcomtype.Checked = (App.KnobControl.KnobController.ConnectionMode = 0)
+        tcptype.Checked = (App.KnobControl.KnobController.ConnectionMode = 1)
 
-        TCPPORT.Text = CStr(KnobController.TcpPort)
+        TCPPORT.Text = CStr(App.KnobControl.KnobController.TcpPort)
         showAllBpCheck.Checked = (MelriZaCommonModule.EditorShowAllBP = 1)
         F8offline.Checked = (MelriZaCommonModule.ConfirmChangesOffline = 1)
         F8online.Checked = (MelriZaCommonModule.ConfirmChangesOnline = 1)
