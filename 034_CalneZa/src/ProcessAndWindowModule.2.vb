@@ -33,4 +33,35 @@ Partial Public Module ProcessAndWindowModule
         Return Not FindProcessByWindowNameBool("ELVENO_ECTDN_MAINMENU_MSG_MANAGER")
     End Function
 
+    ''' <summary>
+    ''' The start check of the device programs: the suite's Bin folder must be there, since the
+    ''' device-database service and the tools are started from it.
+    ''' </summary>
+    Public Function CheckECTDbServiceMain(ByVal applicationName As String, ByVal binFolder As String) As Boolean
+        If System.IO.Directory.Exists(binFolder) Then Return True
+        MsgBox("Can't find the " & applicationName & " installation folder:" & vbCrLf & binFolder, MsgBoxStyle.Critical, "Error")
+        Return False
+    End Function
+
+    ''' <summary>Starts FileName with commandline and returns its process without waiting; Nothing when it can't start.</summary>
+    Public Function ExecProcessLetGoAndReturnProcess(ByVal FileName As String, Optional ByVal commandline As String = "") As Process
+        Try
+            Return Process.Start(New ProcessStartInfo(LocalProgramPath(FileName), commandline) With {.UseShellExecute = False})
+        Catch ex As Exception
+            SuperDebugPrint("catch: " & ex.Message)
+            Return Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' A program's path as this system starts it: the "\" of the Windows paths the callers build
+    ''' (e.g. ".\Bin\X.exe" from a relative data folder) turned into this system's separator, made
+    ''' absolute, since Mono's runtime opens neither a "\" path nor starts a relative one. A bare
+    ''' program name stays as it is, for the system to find.
+    ''' </summary>
+    Public Function LocalProgramPath(ByVal FileName As String) As String
+        If Not FileName.Contains("\") AndAlso Not FileName.Contains("/") Then Return FileName
+        Return System.IO.Path.GetFullPath(FileName.Replace("\"c, System.IO.Path.DirectorySeparatorChar))
+    End Function
+
 End Module

@@ -108,7 +108,7 @@ Public Module ProcessAndWindowModule
             Case "ELVENO_ECTDN_DISPLAY_MSG_MANAGER"
                 Return "MelriZa"
             Case "ELVENO_ECTDN_DEVICEEDITOR_MSG_MANAGER"
-                Return "IxdeLio"
+                Return "IxdeLio2"
             Case "ELVENO_ECTDN_PROGRAMMER_MSG_MANAGER"
                 Return "ZenteVex"
             Case "ELVENO_ECTDN_CHARTINGTOOL_MSG_MANAGER"
@@ -256,6 +256,7 @@ Public Module ProcessAndWindowModule
         Dim tt As Int64
         Dim retval As Integer = 1
         ProcessExited = False
+        FileName = LocalProgramPath(FileName)
         directoryname = System.IO.Path.GetDirectoryName(FileName)
         Dim p As System.Diagnostics.Process = New System.Diagnostics.Process()
         p.StartInfo.WorkingDirectory = directoryname

@@ -296,7 +296,7 @@ Module PackageFile
             ' Messages appear only for a length or checksum mismatch. Every other failure returns
             ' False quietly.
             If nLen <> nExpectedLen Then
-                Messaging.MessageBoxHelper.ShowMessage(My.Forms.frmMDI, Texts.MessageTexts.ReadErrorText, Texts.MessageTexts.ReadErrorCaption, Globals.GlobalData.CurrentLanguage, MsgBoxStyle.OkOnly, 171, Nothing)
+                CalneZa.MessageModule.MessageBoxHelper.ShowMessage(frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 171, Nothing)
             Else
                 lBkPtr = nExpectedLen - 2
                 nCkSumFile = BitConverter.ToUInt16(byFileContent, lBkPtr)
@@ -316,7 +316,7 @@ Module PackageFile
                 nCkSumCalc = BitConverter.ToUInt16(byLV, 0)
 
                 If nCkSumFile <> nCkSumCalc Then
-                    Messaging.MessageBoxHelper.ShowMessage(My.Forms.frmMDI, Texts.MessageTexts.ReadErrorText, Texts.MessageTexts.ReadErrorCaption, Globals.GlobalData.CurrentLanguage, MsgBoxStyle.OkOnly, 172, Nothing)
+                    CalneZa.MessageModule.MessageBoxHelper.ShowMessage(frmMDI, MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, MsgBoxStyle.OkOnly, 172, Nothing)
                 Else
                     ' Tabella dei record
                     lBkPtr = nNumOffsetsArr(0)
@@ -459,7 +459,7 @@ L3:
         Dim strBaseFull As String = Path.GetFullPath(Replace(strBase & "\", "\\", "\"))
         ' The trailing separator stops a sibling folder such as Temp2 from matching a base of
         ' Temp.
-        If Not strBaseFull.EndsWith("\") Then strBaseFull = strBaseFull & "\"
+        If Not strBaseFull.EndsWith(Path.DirectorySeparatorChar) Then strBaseFull = strBaseFull & Path.DirectorySeparatorChar
         Dim strPathFull As String = Path.GetFullPath(strPath)
         ' The base itself does not count as inside, and the comparison ignores case as Windows
         ' paths do.
