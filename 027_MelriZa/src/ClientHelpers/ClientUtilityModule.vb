@@ -25,11 +25,11 @@ Namespace ClientHelpers
         Public Function CheckRequiredDlls() As Boolean
             Dim bAllFound As Boolean = True
             If Not FileModule.FunctionExists_in_DLL("ecbclientdll.dll", "ecbObj_isConnected") Then
-                DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, "Can't find 'EcbClientDLL.dll'!", MsgBoxStyle.OkOnly, "!!!")
+                DialogService.MessageBoxHelper.MsgBoxFrm(AppContext.AppContext.MainForm, "Can't find 'EcbClientDLL.dll'!", MsgBoxStyle.OkOnly, "!!!")
                 bAllFound = False
             End If
             If Not FileModule.FunctionExists_in_DLL("BinGen.dll", "binaryGenerator") Then
-                DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, "Can't find 'BinGen.dll'!", MsgBoxStyle.OkOnly, "!!!")
+                DialogService.MessageBoxHelper.MsgBoxFrm(AppContext.AppContext.MainForm, "Can't find 'BinGen.dll'!", MsgBoxStyle.OkOnly, "!!!")
                 bAllFound = False
             End If
             Return bAllFound
