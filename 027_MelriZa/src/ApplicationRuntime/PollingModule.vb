@@ -425,7 +425,7 @@ Namespace ApplicationRuntime
             For Each windowControls As Dictionary(Of Integer, CtrlWinClass) In MelriZaCommonModule.ControlCache.Values
                 For Each control In windowControls.Values
                     windowIndex = control.windowindex
-                    If MelriZaCommonModule.ItemControllers(windowIndex).PageKey = "" Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = ActiveWindowProvider.GetActiveTabName() Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = MainWindowModule.GetHiddenTabName() Or (AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Or AppContext.AppContext.AlarmManager.AlarmIsBeingConfigured) Or LogService.IsContinuousLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable And Not MelriZaCommonModule.ItemControllers(windowIndex).IsFlagged Or LogService.IsTriggerLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable And MelriZaCommonModule.ItemControllers(windowIndex).IsFlagged Or ForceRefresh Then
+                    If MelriZaCommonModule.ItemControllers(windowIndex).PageKey = "" Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = ActiveWindowProvider.GetActivePageKey() Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = MainWindowModule.GetHiddenTabName() Or (AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Or AppContext.AppContext.AlarmManager.AlarmIsBeingConfigured) Or LogService.IsContinuousLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable And Not MelriZaCommonModule.ItemControllers(windowIndex).IsFlagged Or LogService.IsTriggerLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable And MelriZaCommonModule.ItemControllers(windowIndex).IsFlagged Or ForceRefresh Then
                         deviceName = control.DbMisBasePuro_get()
                         ' deviceName is set above even when the device is not planned, so the
                         ' reference-channel reads below use this control's device.
@@ -808,7 +808,7 @@ Namespace ApplicationRuntime
             Dim calibrationArray As MelriZa.Controllo_tipo_CalibrationArray
             For windowIndex = 0 To UBound(MelriZaCommonModule.FormStates)
                 If MelriZaCommonModule.FormStates(windowIndex).Loaded Then
-                    If MelriZaCommonModule.ItemControllers(windowIndex).PageKey = "" Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = ActiveWindowProvider.GetActiveTabName() Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = MainWindowModule.GetHiddenTabName() Then
+                    If MelriZaCommonModule.ItemControllers(windowIndex).PageKey = "" Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = ActiveWindowProvider.GetActivePageKey() Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = MainWindowModule.GetHiddenTabName() Then
                         arrayRefAddress = New AddressS
                         If MelriZaCommonModule.FormStates(windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
                             For Each arrayControl In MelriZaCommonModule.ControlCache(windowIndex).Values
@@ -852,7 +852,7 @@ Namespace ApplicationRuntime
 
             For windowIndex = 0 To UBound(MelriZaCommonModule.FormStates)
                 If MelriZaCommonModule.FormStates(windowIndex).Loaded Then
-                    If MelriZaCommonModule.ItemControllers(windowIndex).PageKey = "" Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = ActiveWindowProvider.GetActiveTabName() Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = MainWindowModule.GetHiddenTabName() Or (AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Or AppContext.AppContext.AlarmManager.AlarmIsBeingConfigured) Or LogService.IsContinuousLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable Or LogService.IsTriggerLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable Then
+                    If MelriZaCommonModule.ItemControllers(windowIndex).PageKey = "" Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = ActiveWindowProvider.GetActivePageKey() Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = MainWindowModule.GetHiddenTabName() Or (AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Or AppContext.AppContext.AlarmManager.AlarmIsBeingConfigured) Or LogService.IsContinuousLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable Or LogService.IsTriggerLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable Then
                         If MelriZaCommonModule.FormStates(windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
                             For Each stabilityControl As CtrlWinClass In MelriZaCommonModule.ControlCache(windowIndex).Values
                                 Select Case stabilityControl.tipo
@@ -1016,7 +1016,7 @@ Namespace ApplicationRuntime
             Dim readExtraChannels As Boolean
             For windowIndex = 0 To UBound(MelriZaCommonModule.FormStates)
                 If MelriZaCommonModule.FormStates(windowIndex).Loaded And MelriZaCommonModule.FormStates(windowIndex).QuantitaOggettiFinestra > 0 Then
-                    If MelriZaCommonModule.ItemControllers(windowIndex).PageKey = "" Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = ActiveWindowProvider.GetActiveTabName() Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = MainWindowModule.GetHiddenTabName() Or (AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Or AppContext.AppContext.AlarmManager.AlarmIsBeingConfigured) Or LogService.IsContinuousLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable And Not MelriZaCommonModule.ItemControllers(windowIndex).IsFlagged Or LogService.IsTriggerLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable And MelriZaCommonModule.ItemControllers(windowIndex).IsFlagged Or ForceRefresh Then
+                    If MelriZaCommonModule.ItemControllers(windowIndex).PageKey = "" Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = ActiveWindowProvider.GetActivePageKey() Or MelriZaCommonModule.ItemControllers(windowIndex).PageKey = MainWindowModule.GetHiddenTabName() Or (AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Or AppContext.AppContext.AlarmManager.AlarmIsBeingConfigured) Or LogService.IsContinuousLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable And Not MelriZaCommonModule.ItemControllers(windowIndex).IsFlagged Or LogService.IsTriggerLogging And MelriZaCommonModule.FormStates(windowIndex).LogEnable And MelriZaCommonModule.ItemControllers(windowIndex).IsFlagged Or ForceRefresh Then
                         If MelriZaCommonModule.FormStates(windowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
                             For Each arrayControl As CtrlWinClass In MelriZaCommonModule.ControlCache(windowIndex).Values
                                 If arrayControl.DbMisBasePuro_get() <> "" Then

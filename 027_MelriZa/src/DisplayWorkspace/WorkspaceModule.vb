@@ -394,7 +394,7 @@ Module WorkspaceModule
                     dr = .Rows(.Rows.Count - 1)
 
                     dr("PageName") = xSuperTabItem.Name
-                    dr("Current") = (ActiveWindowProvider.GetCurrentPageName() = xSuperTabItem.Name)
+                    dr("Current") = (ActiveWindowProvider.GetActivePageKey() = xSuperTabItem.Name)
 
                     ' Bars and layouts exist only in docked mode (LastErrorCode = 1). Otherwise
                     ' BarCount and Layout stay empty for this page.
@@ -843,7 +843,7 @@ Module WorkspaceModule
         For j As Integer = 0 To MaxSubScreensIndex
             If MelriZaCommonModule.FormStates(j).Loaded Then
                 If MelriZaCommonModule.ItemControllers(j).IsOpen Then
-                    If MelriZaCommonModule.ItemControllers(j).PageKey = ActiveWindowProvider.GetCurrentPageName() Then
+                    If MelriZaCommonModule.ItemControllers(j).PageKey = ActiveWindowProvider.GetActivePageKey() Then
                         Dim xBar As DevComponents.DotNetBar.Bar = xUserControlTabContainer.GetBarFromWindowIndex(j)
                         If xBar.Visible = False Then
                             xBar.Visible = True
@@ -1298,10 +1298,10 @@ Module WorkspaceModule
                     ' The controller array can be shorter than FormStates, so indices beyond it
                     ' are skipped.
                     If MelriZaCommonModule.ItemControllers.Length > j Then
-                        If MelriZaCommonModule.ItemControllers(j).PageKey = ActiveWindowProvider.GetCurrentPageName() Or MelriZaCommonModule.ItemControllers(j).PageKey = MainWindowModule.GetHiddenTabName() Then
+                        If MelriZaCommonModule.ItemControllers(j).PageKey = ActiveWindowProvider.GetActivePageKey() Or MelriZaCommonModule.ItemControllers(j).PageKey = MainWindowModule.GetHiddenTabName() Then
                             If MelriZaCommonModule.LastErrorCode = 1 Then
                                 Dim xUserControlTabContainer As UserControlTabContainer
-                                xUserControlTabContainer = CalibrationTools.FindPageByKey(ActiveWindowProvider.GetCurrentPageName())
+                                xUserControlTabContainer = CalibrationTools.FindPageByKey(ActiveWindowProvider.GetActivePageKey())
                                 Dim xBar As DevComponents.DotNetBar.Bar = xUserControlTabContainer.GetBarFromWindowIndex(j)
                                 If xBar.Visible = False Then
                                     xBar.Visible = True

@@ -187,7 +187,7 @@ Namespace StripChart
                     ' impose 350 x 350 while the chart is shown.
                     imposedSize.Width = 250
                     imposedSize.Height = 200
-                    If ActiveWindowProvider.xnkrDNV16Xh = False Then
+                    If ActiveWindowProvider.IsMetroStyle = False Then
                         DirectCast(_owner.ChildForm, MelriZa.ChildForm_NATIVE).MinimumSize = imposedSize
                     Else
                         DirectCast(_owner.ChildForm, MelriZa.ChildForm_METRO).MinimumSize = imposedSize
@@ -1241,7 +1241,7 @@ Namespace StripChart
                     imposedSize.Width = 350
                     imposedSize.Height = 350
 
-                    If ActiveWindowProvider.xnkrDNV16Xh = False Then
+                    If ActiveWindowProvider.IsMetroStyle = False Then
                         DirectCast(_owner.ChildForm, MelriZa.ChildForm_NATIVE).MinimumSize = imposedSize
                     Else
                         DirectCast(_owner.ChildForm, MelriZa.ChildForm_METRO).MinimumSize = imposedSize
@@ -2111,7 +2111,7 @@ Namespace StripChart
             Public Sub EnforceMinimumSize()
 
                 If IsNothing(_owner.ChildForm) = False Then
-                    If ActiveWindowProvider.xnkrDNV16Xh = False Then
+                    If ActiveWindowProvider.IsMetroStyle = False Then
                         With DirectCast(_owner.ChildForm, MelriZa.ChildForm_NATIVE)
                             ' A minimized window is not resized. Otherwise it is grown to at least
                             ' 350 x 350, the minimum set in EnterDisplayMode.

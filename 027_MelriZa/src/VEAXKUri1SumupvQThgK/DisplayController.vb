@@ -287,7 +287,7 @@ Partial Friend Class DisplayController
         If ChildForm IsNot Nothing Then
             ' The child window is cast to the NATIVE or METRO form depending on this setting.
             ' Pairing the setting with the other form type makes the cast throw.
-            If ActiveWindowProvider.IsCustomTextIdEnabled = False Then
+            If ActiveWindowProvider.IsMetroStyle = False Then
                 CType(ChildForm, MelriZa.ChildForm_NATIVE).Icon = CalibrationTools.GetContainerIcon(MelriZaCommonModule.FormStates(FormIndex).ContainerType, fname, True, MelriZaCommonModule.FormStates(FormIndex).LogEnable)
             Else
                 CType(ChildForm, MelriZa.ChildForm_METRO).Icon = CalibrationTools.GetContainerIcon(MelriZaCommonModule.FormStates(FormIndex).ContainerType, fname, True, MelriZaCommonModule.FormStates(FormIndex).LogEnable)

@@ -325,7 +325,7 @@ Namespace VEAXKUri1SumupvQThgK
             If ChildForm IsNot Nothing Then
                 ' Bounds are logged only for the native style, because LogChildFormBounds casts to
                 ' ChildForm_NATIVE.
-                If ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     LogChildFormBounds()
                 End If
             End If
@@ -336,7 +336,7 @@ Namespace VEAXKUri1SumupvQThgK
             ' Same as OnHostResized, but only between OnActivated and OnDeactivated.
             If _isActive = True Then
                 If ChildForm IsNot Nothing Then
-                    If ActiveWindowProvider.UseMetroStyle = False Then
+                    If ActiveWindowProvider.IsMetroStyle = False Then
                         LogChildFormBounds()
                     End If
                 End If
@@ -395,7 +395,7 @@ Namespace VEAXKUri1SumupvQThgK
             ' is no child.
             If _cachedWidth <> ContentPanel.Width Or _cachedHeight <> ContentPanel.Height Then
                 If ChildForm IsNot Nothing Then
-                    If ActiveWindowProvider.UseMetroStyle = False Then
+                    If ActiveWindowProvider.IsMetroStyle = False Then
                         If CType(ChildForm, MelriZa.ChildForm_NATIVE).Visible Then
                             RefreshLayoutForMode(True)
                         End If
@@ -443,7 +443,7 @@ Namespace VEAXKUri1SumupvQThgK
         ''' </summary>
         Public Function GetChildTop() As Integer
             If ChildForm IsNot Nothing Then
-                If ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     Return CType(ChildForm, MelriZa.ChildForm_NATIVE).Top
                 Else
                     Return CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Top
@@ -455,7 +455,7 @@ Namespace VEAXKUri1SumupvQThgK
 
         Public Sub SetChildTop(ByVal value As Integer)
             If ChildForm IsNot Nothing Then
-                If ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     CType(ChildForm, MelriZa.ChildForm_NATIVE).Top = value
                 Else
                     CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Top = value
@@ -469,7 +469,7 @@ Namespace VEAXKUri1SumupvQThgK
 
         Public Function GetChildBottom() As Integer
             If ChildForm IsNot Nothing Then
-                If ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     Return CType(ChildForm, MelriZa.ChildForm_NATIVE).Bottom
                 Else
                     Return CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Bottom
@@ -482,7 +482,7 @@ Namespace VEAXKUri1SumupvQThgK
 
         Public Function GetChildLeft() As Integer
             If ChildForm IsNot Nothing Then
-                If ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     Return CType(ChildForm, MelriZa.ChildForm_NATIVE).Left
                 Else
                     Return CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Left
@@ -494,7 +494,7 @@ Namespace VEAXKUri1SumupvQThgK
 
         Public Sub SetChildLeft(ByVal value As Integer)
             If ChildForm IsNot Nothing Then
-                If ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     CType(ChildForm, MelriZa.ChildForm_NATIVE).Left = value
                 Else
                     CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Left = value
@@ -506,7 +506,7 @@ Namespace VEAXKUri1SumupvQThgK
 
         Public Function GetChildRight() As Integer
             If ChildForm IsNot Nothing Then
-                If ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     Return CType(ChildForm, MelriZa.ChildForm_NATIVE).Right
                 Else
                     Return CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Right
@@ -518,7 +518,7 @@ Namespace VEAXKUri1SumupvQThgK
         End Function
         Public Function GetChildWidth() As Integer
             If ChildForm IsNot Nothing Then
-                If ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     Return CType(ChildForm, MelriZa.ChildForm_NATIVE).Width
                 Else
                     Return CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Width
@@ -530,7 +530,7 @@ Namespace VEAXKUri1SumupvQThgK
 
         Public Sub SetChildWidth(ByVal value As Integer)
             If ChildForm IsNot Nothing Then
-                If ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     CType(ChildForm, MelriZa.ChildForm_NATIVE).Width = value
                 Else
                     CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Width = value
@@ -542,7 +542,7 @@ Namespace VEAXKUri1SumupvQThgK
 
         Public Function GetChildHeight() As Integer
             If ChildForm IsNot Nothing Then
-                If ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     Return CType(ChildForm, MelriZa.ChildForm_NATIVE).Height
                 Else
                     Return CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Height
@@ -554,7 +554,7 @@ Namespace VEAXKUri1SumupvQThgK
 
         Public Sub SetChildHeight(ByVal value As Integer)
             If ChildForm IsNot Nothing Then
-                If ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     CType(ChildForm, MelriZa.ChildForm_NATIVE).Height = value
                 Else
                     CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Height = value
@@ -566,7 +566,7 @@ Namespace VEAXKUri1SumupvQThgK
 
         Public Sub RefreshChild()
             If ChildForm IsNot Nothing Then
-                If ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     CType(ChildForm, MelriZa.ChildForm_NATIVE).Refresh()
                 Else
                     CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Refresh()

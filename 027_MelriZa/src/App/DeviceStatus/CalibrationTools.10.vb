@@ -231,7 +231,7 @@ Namespace App.DeviceStatus
             For i As Short = 0 To UBound(FormStates)
                 If FormStates(i).Loaded Then
                     ' This assumes ItemControllers has an entry for every loaded FormStates slot.
-                    If ItemControllers(i).PageKey = ActiveWindowProvider.GetCurrentPageName() Then
+                    If ItemControllers(i).PageKey = ActiveWindowProvider.GetActivePageKey() Then
                         CountMatchingPages = CountMatchingPages + 1
                     End If
                 End If
@@ -313,7 +313,7 @@ Namespace App.DeviceStatus
 
                                         ' The tab is switched only when the page has a name and it
                                         ' differs from the current page.
-                                        If ActiveWindowProvider.GetCurrentPageName() <> ItemControllers(currentActivePageNO).PageKey And ItemControllers(currentActivePageNO).PageKey <> "" Then
+                                        If ActiveWindowProvider.GetActivePageKey() <> ItemControllers(currentActivePageNO).PageKey And ItemControllers(currentActivePageNO).PageKey <> "" Then
                                             AppContext.AppContext.MainForm.PagesTabStrip.SelectedTab = AppContext.AppContext.MainForm.PagesTabStrip.GetItem(ItemControllers(currentActivePageNO).PageKey)
                                         End If
 
@@ -340,7 +340,7 @@ Namespace App.DeviceStatus
 
                             ' The cast follows UseMetroStyle, so ChildForms must hold only forms
                             ' of the matching type.
-                            If Not ActiveWindowProvider.UseMetroStyle Then
+                            If Not ActiveWindowProvider.IsMetroStyle Then
                                 fss = CType(Aform, ChildForm_NATIVE).GetwindowIndex()
                             Else
                                 fss = CType(Aform, ChildForm_METRO).GetwindowIndex()
@@ -350,7 +350,7 @@ Namespace App.DeviceStatus
                                 ' An exception here leaves the result False, which lets the
                                 ' fixed-screen search below run.
                                 Try
-                                    If Not ActiveWindowProvider.UseMetroStyle Then
+                                    If Not ActiveWindowProvider.IsMetroStyle Then
                                         CType(Aform, ChildForm_NATIVE).Select()
                                         If FormStates(dbindex).RealChild Then CType(Aform, ChildForm_NATIVE).Focus()
 
@@ -381,7 +381,7 @@ Namespace App.DeviceStatus
 
                     ' This deactivates every other form by currentActivePageNO. If dbindex matched
                     ' no form, the previously active page is the one kept active.
-                    If Not ActiveWindowProvider.UseMetroStyle Then
+                    If Not ActiveWindowProvider.IsMetroStyle Then
                         For Each Aform As ChildForm_NATIVE In AppContext.AppContext.ChildForms
                             If Aform Is Nothing Then
                                 Continue For

@@ -130,7 +130,7 @@ Partial Module CalibrationTools
             ' and a docked tab is built only when the whole test is false.
             If LastErrorCode = 0 And barradima <> "" Or Not visibleParent Then
 
-                If Not ActiveWindowProvider.RibbonOn411 Then
+                If Not ActiveWindowProvider.IsMetroStyle Then
                     ChildForms(indice) = New ChildForm_NATIVE(indice)
                     CType(ChildForms(indice), ChildForm_NATIVE).MaximizeBox = maxBoxAttivato
                     CType(ChildForms(indice), ChildForm_NATIVE).Visible = False
