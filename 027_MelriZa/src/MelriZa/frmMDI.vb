@@ -88,7 +88,7 @@ Public Class frmMDI
         ' Sends the FormWindowState value as an integer: Normal 0, Minimized 1, Maximized 2.
         CalibrationNotifier.NotifyMainMenuWindowState(CInt(Me.WindowState))
         WorkspaceModule.BuildExportWorkspace()
-        MainWindowModule.ReDimActiveScreens()
+        MainWindowModule.LayoutTabPages()
     End Sub
 
     ''' <summary>
@@ -97,7 +97,7 @@ Public Class frmMDI
     ''' </summary>
     Private Sub frmMDI_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.ResizeEnd
         WorkspaceModule.BuildExportWorkspace()
-        MainWindowModule.ReDimActiveScreens()
+        MainWindowModule.LayoutTabPages()
     End Sub
 
 
