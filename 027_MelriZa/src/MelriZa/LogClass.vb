@@ -153,7 +153,7 @@ Public Class LogClass
                 AlternativeIntervalLastTrueTime = dataCorrente
             Else
                 Dim alternative_diff As Double
-                alternative_diff = ApplicationState.LogService.TicksToMilliseconds(dataCorrente.Ticks) - ApplicationState.LogService.TicksToMilliseconds(AlternativeIntervalLastTrueTime.Ticks)
+                alternative_diff = LogService.TicksToMilliseconds(dataCorrente.Ticks) - LogService.TicksToMilliseconds(AlternativeIntervalLastTrueTime.Ticks)
                 ' Example: sAfter = 2, condition last true at 10.0 s, now 11.5 s: 1500 ms is
                 ' within 2000 ms, so the alternative interval is still used.
                 ' AlternativeIntervalLastTrueTime starts at Date.MinValue, so the normal interval
@@ -172,7 +172,7 @@ Public Class LogClass
         ' A one-shot manual row never triggers autosave or splitting. AutoSaveIntervalValue is in
         ' seconds; 0 or a non-numeric setting turns it off. Example: 60 saves every 60000 ms.
         If Not OneSingleRow And AutoSaveIntervalValue > 0 Then
-            If ApplicationState.LogService.TicksToMilliseconds(dataCorrente.Ticks) - ApplicationState.LogService.TicksToMilliseconds(LastAutoSaveTime.Ticks) >= AutoSaveIntervalValue * 1000 Then
+            If LogService.TicksToMilliseconds(dataCorrente.Ticks) - LogService.TicksToMilliseconds(LastAutoSaveTime.Ticks) >= AutoSaveIntervalValue * 1000 Then
                 Gestione_Log_Mid_Save(primafinestra, ultimafinestra)
                 LastAutoSaveTime = dataCorrente
             End If
@@ -182,9 +182,9 @@ Public Class LogClass
             ' Splitting closes the current files with Splitted = True, which numbers them _F1, _F2
             ' and so on. It then starts a new session with the parameters stored for this mode, so
             ' setting changes apply from the next file.
-            If ApplicationState.LogService.TicksToMilliseconds(dataCorrente.Ticks) - ApplicationState.LogService.TicksToMilliseconds(LastStopAndRestartTime.Ticks) >= StopAndRestartIntervalValue * 1000 Then
+            If LogService.TicksToMilliseconds(dataCorrente.Ticks) - LogService.TicksToMilliseconds(LastStopAndRestartTime.Ticks) >= StopAndRestartIntervalValue * 1000 Then
                 Gestione_Log_End(primafinestra, ultimafinestra, True, "")
-                Gestione_Log_Start(ApplicationState.LogService.LogParametersByMode(MYLOGMODE), primafinestra, ultimafinestra)
+                Gestione_Log_Start(LogService.LogParametersByMode(MYLOGMODE), primafinestra, ultimafinestra)
                 ' Set after Gestione_Log_Start, which had set it to the new InizioLog.
                 LastStopAndRestartTime = dataCorrente
             End If
@@ -192,7 +192,7 @@ Public Class LogClass
 
         ' soglia is 0, so a row is composed on every call unless the clock moved backwards.
         ' Spacing by intervallo_usato is applied in WriteLogRow.
-        If ApplicationState.LogService.TicksToMilliseconds(dataCorrente.Ticks) - ApplicationState.LogService.TicksToMilliseconds(LastTime.Ticks) >= soglia Or OneSingleRow Then
+        If LogService.TicksToMilliseconds(dataCorrente.Ticks) - LogService.TicksToMilliseconds(LastTime.Ticks) >= soglia Or OneSingleRow Then
             LastTime = dataCorrente
             ritorno = Log_ComposizioneRigaData(dataCorrente, primafinestra, ultimafinestra, intervallo_usato)
         End If
@@ -254,8 +254,8 @@ Public Class LogClass
         If Splitted Then
             ' The counter is per mode and keeps rising over the whole run of splits. Example: the
             ' third split saves with suffix _F3.
-            ApplicationState.LogService.LogFilesNumber(MYLOGMODE) += 1
-            Suffix = "_F" & CStr(ApplicationState.LogService.LogFilesNumber(MYLOGMODE)).Trim()
+            LogService.LogFilesNumber(MYLOGMODE) += 1
+            Suffix = "_F" & CStr(LogService.LogFilesNumber(MYLOGMODE)).Trim()
         End If
 
         start_Long = Environment.TickCount
@@ -330,7 +330,7 @@ Public Class LogClass
                 finalMDFFileName = percorso_eccezione & "\" & mdfLogName
             End If
         Else
-            percorso_cartella_target = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, SezioneLog, "Directory", False)
+            percorso_cartella_target = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, SezioneLog, "Directory", False)
             If System.IO.Directory.Exists(percorso_cartella_target) Then
                 percorso_eccezione = percorso_cartella_target
             End If
@@ -356,21 +356,21 @@ Public Class LogClass
             'SAVE ASK!!
             If CustomLogFileName And Not MidSave And Not Splitted And Not GetFreezeRayStatus() Then
                 If logETL And Not MidSave Then
-                    If Not SalvaFile(AppContext.AppContext.OwnerWindow, finalETLFileName, AppContext.AppContext.GetCaptionString("CmdOpenFile", "SAVE_LOG_TITLE", Nothing), ETLLOGNAME, "ETL", "", percorso_eccezione, True) Then
+                    If Not SalvaFile(AppContext.AppContext.MainForm, finalETLFileName, AppContext.AppContext.LoadPhrase("CmdOpenFile", "SAVE_LOG_TITLE", Nothing), ETLLOGNAME, "ETL", "", percorso_eccezione, True) Then
                         finalETLFileName = ""
                         ETLLOGNAME = ""
                     End If
                 End If
 
                 If logEBL Then
-                    If Not SalvaFile(AppContext.AppContext.OwnerWindow, finalEBLFileName, AppContext.AppContext.GetCaptionString("CmdOpenFile", "SAVE_LOG_TITLE", Nothing), EBLLOGNAME, "EBL", "", percorso_eccezione, True) Then
+                    If Not SalvaFile(AppContext.AppContext.MainForm, finalEBLFileName, AppContext.AppContext.LoadPhrase("CmdOpenFile", "SAVE_LOG_TITLE", Nothing), EBLLOGNAME, "EBL", "", percorso_eccezione, True) Then
                         finalEBLFileName = ""
                         EBLLOGNAME = ""
                     End If
                 End If
 
                 If logMDF And Not MidSave Then
-                    If Not SalvaFile(AppContext.AppContext.OwnerWindow, finalMDFFileName, AppContext.AppContext.GetCaptionString("CmdOpenFile", "SAVE_LOG_TITLE", Nothing), mdfLogName, MDFEXTENSION, "", percorso_eccezione, True) Then
+                    If Not SalvaFile(AppContext.AppContext.MainForm, finalMDFFileName, AppContext.AppContext.LoadPhrase("CmdOpenFile", "SAVE_LOG_TITLE", Nothing), mdfLogName, MDFEXTENSION, "", percorso_eccezione, True) Then
                         finalMDFFileName = ""
                         mdfLogName = ""
                     End If
@@ -389,7 +389,7 @@ Public Class LogClass
                     ' Only a final, unsplit save remembers the folder, both in the device settings
                     ' under SezioneLog and in the registry.
                     If Not MidSave And Not Splitted Then
-                        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, SezioneLog, "Directory", FileModule.GetPath(finalETLFileName), False, False)
+                        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, SezioneLog, "Directory", FileModule.GetPath(finalETLFileName), False, False)
                         Try
                             CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("LogDirectory", FileModule.GetPath(finalETLFileName))
                         Catch ex As Exception
@@ -437,9 +437,9 @@ Public Class LogClass
 
             ' Split files are recorded so the final save can renumber them.
             If Splitted Then
-                ApplicationState.LogService.EtlLogFilesList(MYLOGMODE).Add(finalETLFileName)
+                LogService.EtlLogFilesList(MYLOGMODE).Add(finalETLFileName)
             End If
-            EliminoFileTemporaneiERinominoFileIntermedi(finalETLFileName, percorso_eccezione, MidSave, Splitted, ApplicationState.LogService.EtlLogFilesList(MYLOGMODE))
+            EliminoFileTemporaneiERinominoFileIntermedi(finalETLFileName, percorso_eccezione, MidSave, Splitted, LogService.EtlLogFilesList(MYLOGMODE))
         End If
 
         If (logEBL Or MidSave) And finalEBLFileName <> "" Then
@@ -472,9 +472,9 @@ Public Class LogClass
                 End If
 
                 If Splitted Then
-                    ApplicationState.LogService.EblLogFilesList(MYLOGMODE).Add(finalEBLFileName)
+                    LogService.EblLogFilesList(MYLOGMODE).Add(finalEBLFileName)
                 End If
-                EliminoFileTemporaneiERinominoFileIntermedi(finalEBLFileName, percorso_eccezione, MidSave, Splitted, ApplicationState.LogService.EblLogFilesList(MYLOGMODE))
+                EliminoFileTemporaneiERinominoFileIntermedi(finalEBLFileName, percorso_eccezione, MidSave, Splitted, LogService.EblLogFilesList(MYLOGMODE))
 
                 ' Each mode remembers its own folder, independent of SezioneLog: MANUAL under
                 ' ManualLog, FIXEDAREA under BackGroundLog, the others under Log.
@@ -483,7 +483,7 @@ Public Class LogClass
 
                     Case LogModeEnum.MANUAL
                         If Not MidSave And Not Splitted Then
-                            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "ManualLog", "Directory", FileModule.GetPath(finalEBLFileName), False, False)
+                            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "ManualLog", "Directory", FileModule.GetPath(finalEBLFileName), False, False)
                             Try
                                 CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("ManualLogDirectory", FileModule.GetPath(finalEBLFileName))
                             Catch ex As Exception
@@ -492,7 +492,7 @@ Public Class LogClass
                         End If
                     Case LogModeEnum.FIXEDAREA
                         If Not MidSave And Not Splitted Then
-                            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "BackGroundLog", "Directory", FileModule.GetPath(finalEBLFileName), False, False)
+                            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "BackGroundLog", "Directory", FileModule.GetPath(finalEBLFileName), False, False)
                             Try
                                 CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("BackGroundLogDirectory", FileModule.GetPath(finalEBLFileName))
                             Catch ex As Exception
@@ -501,7 +501,7 @@ Public Class LogClass
                         End If
                     Case Else
                         If Not MidSave And Not Splitted Then
-                            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "Directory", FileModule.GetPath(finalEBLFileName), False, False)
+                            AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "Directory", FileModule.GetPath(finalEBLFileName), False, False)
                             Try
                                 CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("LogDirectory", FileModule.GetPath(finalEBLFileName))
                             Catch ex As Exception
@@ -541,16 +541,16 @@ Public Class LogClass
                 End If
 
                 If Splitted Then
-                    ApplicationState.LogService.MdfLogFilesList(MYLOGMODE).Add(finalMDFFileName)
+                    LogService.MdfLogFilesList(MYLOGMODE).Add(finalMDFFileName)
                 End If
-                EliminoFileTemporaneiERinominoFileIntermedi(finalMDFFileName, percorso_eccezione, MidSave, Splitted, ApplicationState.LogService.MdfLogFilesList(MYLOGMODE))
+                EliminoFileTemporaneiERinominoFileIntermedi(finalMDFFileName, percorso_eccezione, MidSave, Splitted, LogService.MdfLogFilesList(MYLOGMODE))
             End If
 
             Select Case MYLOGMODE
                 Case LogModeEnum.STRIPCHARTSNAPSHOT
                 Case LogModeEnum.MANUAL
                     If Not MidSave And Not Splitted Then
-                        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "ManualLog", "Directory", FileModule.GetPath(finalMDFFileName), False, False)
+                        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "ManualLog", "Directory", FileModule.GetPath(finalMDFFileName), False, False)
                         Try
                             CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("ManualLogDirectory", FileModule.GetPath(finalMDFFileName))
                         Catch ex As Exception
@@ -559,7 +559,7 @@ Public Class LogClass
                     End If
                 Case LogModeEnum.FIXEDAREA
                     If Not MidSave And Not Splitted Then
-                        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "BackGroundLog", "Directory", FileModule.GetPath(finalMDFFileName), False, False)
+                        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "BackGroundLog", "Directory", FileModule.GetPath(finalMDFFileName), False, False)
                         Try
                             CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("BackGroundLogDirectory", FileModule.GetPath(finalMDFFileName))
                         Catch ex As Exception
@@ -568,7 +568,7 @@ Public Class LogClass
                     End If
                 Case Else
                     If Not MidSave And Not Splitted Then
-                        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDevice, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "Directory", FileModule.GetPath(finalMDFFileName), False, False)
+                        AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Log", "Directory", FileModule.GetPath(finalMDFFileName), False, False)
                         Try
                             CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("LogDirectory", FileModule.GetPath(finalMDFFileName))
                         Catch ex As Exception
@@ -627,7 +627,7 @@ Public Class LogClass
 
         ' The pad width is the digit count of the split counter. Example: after 12 splits the
         ' width is 2, so _F3 becomes _F03 and the final file becomes _F13.
-        len = CStr(ApplicationState.LogService.LogFilesNumber(MYLOGMODE)).Trim.Length
+        len = CStr(LogService.LogFilesNumber(MYLOGMODE)).Trim.Length
         cartella = IO.Path.GetDirectoryName(fullfilename)
         nomeBase = IO.Path.GetFileNameWithoutExtension(fullfilename)
 
@@ -678,10 +678,10 @@ Public Class LogClass
 
             ' The final file takes the number after the last split, so the series reads _F1 ...
             ' _Fn, then _Fn+1.
-            If ApplicationState.LogService.LogFilesNumber(MYLOGMODE) > 0 Then
+            If LogService.LogFilesNumber(MYLOGMODE) > 0 Then
                 Dim partA As String, partD As String
                 partA = fullfilename
-                partD = cartella & "\" & nomeBase & "_F" & CStr(ApplicationState.LogService.LogFilesNumber(MYLOGMODE) + 1).Trim.PadLeft(len, "0"c) & "." & Estensione
+                partD = cartella & "\" & nomeBase & "_F" & CStr(LogService.LogFilesNumber(MYLOGMODE) + 1).Trim.PadLeft(len, "0"c) & "." & Estensione
                 If partA <> partD Then
                     If System.IO.File.Exists(partD) Then
                         System.IO.File.Delete(partD)
@@ -772,13 +772,13 @@ Public Class LogClass
 
         Select Case MYLOGMODE
             Case LogModeEnum.GENERAL
-                AppContext.AppContext.MainWindowForm.SBL_LogGeneraleInfo.Text = ""
-                AppContext.AppContext.MainWindowForm.SBL_LogGeneraleInfo.Visible = False
-                ApplicationState.LogService.RefreshLogIndicators()
+                AppContext.AppContext.MainForm.SBL_LogGeneraleInfo.Text = ""
+                AppContext.AppContext.MainForm.SBL_LogGeneraleInfo.Visible = False
+                LogService.RefreshLogIndicators()
             Case LogModeEnum.MANUAL
-                AppContext.AppContext.MainWindowForm.SBL_LogManualeInfo.Text = ""
-                AppContext.AppContext.MainWindowForm.SBL_LogManualeInfo.Visible = False
-                ApplicationState.LogService.RefreshLogIndicators()
+                AppContext.AppContext.MainForm.SBL_LogManualeInfo.Text = ""
+                AppContext.AppContext.MainForm.SBL_LogManualeInfo.Visible = False
+                LogService.RefreshLogIndicators()
         End Select
 
         ' LogRows is reset here, so Gestione_Log_Save must run first.
@@ -914,15 +914,15 @@ Public Class LogClass
             ' others misaligns columns. Windows must be loaded and log-enabled, and snapshots
             ' ignore LogEnable. Strip-chart windows are logged only in FIXEDAREA and snapshot
             ' modes; other windows are logged in every mode except FIXEDAREA.
-            If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(iiLogChan).Loaded And (W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(iiLogChan).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
-                If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(iiLogChan).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(iiLogChan).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
+            If MelriZaCommonModule.FormStates(iiLogChan).Loaded And (MelriZaCommonModule.FormStates(iiLogChan).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
+                If MelriZaCommonModule.ItemControllers(iiLogChan).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not MelriZaCommonModule.ItemControllers(iiLogChan).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
                     App.DeviceStatus.CalibrationTools.RenumberControlsOrder(iiLogChan)
-                    If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(iiLogChan).QuantitaOggettiFinestra > 0 Then
+                    If MelriZaCommonModule.FormStates(iiLogChan).QuantitaOggettiFinestra > 0 Then
                         If App.DeviceStatus.CalibrationTools.CountActiveUpdatableControls(iiLogChan) > 0 Then
                             ETLLogPrintLine(ModuloLog_FileNumber, " " & separatore)
                             MyLOGSESSION.Sessione_Intestazione = MyLOGSESSION.Sessione_Intestazione & separatore & vbCrLf
-                            ETLLogPrintLine(ModuloLog_FileNumber, " " & Trim(W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(iiLogChan).DatabaseName) & vbCrLf)
-                            MyLOGSESSION.Sessione_Intestazione = MyLOGSESSION.Sessione_Intestazione & W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(iiLogChan).DatabaseName & vbCrLf & vbCrLf
+                            ETLLogPrintLine(ModuloLog_FileNumber, " " & Trim(MelriZaCommonModule.FormStates(iiLogChan).DatabaseName) & vbCrLf)
+                            MyLOGSESSION.Sessione_Intestazione = MyLOGSESSION.Sessione_Intestazione & MelriZaCommonModule.FormStates(iiLogChan).DatabaseName & vbCrLf & vbCrLf
                             App.DeviceStatus.CalibrationTools.BuildReportLines(iiLogChan)
                             For iic As Integer = 1 To UBound(App.DeviceStatus.CalibrationTools.ExcludedTitles)
                                 ETLLogPrintLine(ModuloLog_FileNumber, " " & Trim(App.DeviceStatus.CalibrationTools.ExcludedTitles(iic)))
@@ -977,12 +977,12 @@ Public Class LogClass
         ' If the trigger channels cannot be resolved, the trigger is switched off on the object
         ' itself.
         If triggerModeLogging.Enabled Then
-            If Not triggerModeLogging.GetChannelList(AppContext.AppContext.OwnerWindow, True, AppContext.AppContext.AlterDevice) Then
+            If Not triggerModeLogging.GetChannelList(AppContext.AppContext.MainForm, True, AppContext.AppContext.AlterDeviceMode) Then
                 triggerModeLogging.Enabled = False
             End If
         End If
         If triggerModeAlternativeInterval.Enabled Then
-            If Not triggerModeAlternativeInterval.GetChannelList(AppContext.AppContext.OwnerWindow, True, AppContext.AppContext.AlterDevice) Then
+            If Not triggerModeAlternativeInterval.GetChannelList(AppContext.AppContext.MainForm, True, AppContext.AppContext.AlterDeviceMode) Then
                 triggerModeAlternativeInterval.Enabled = False
             End If
         End If
@@ -1129,7 +1129,7 @@ Public Class LogClass
             If TimeOptionIndex = 0 Then
                 ' Example: a row 1234 ms after InizioLog gives 1.234, and the period is then
                 ' replaced by the separator from GET_SEPARATORE.
-                stringa_al_secondo = NUM_to_STRINGA_decimali((ApplicationState.LogService.TicksToMilliseconds(riga.Tempo_Date.Ticks) - ApplicationState.LogService.TicksToMilliseconds(InizioLog.Ticks)) / 1000, 3)
+                stringa_al_secondo = NUM_to_STRINGA_decimali((LogService.TicksToMilliseconds(riga.Tempo_Date.Ticks) - LogService.TicksToMilliseconds(InizioLog.Ticks)) / 1000, 3)
                 separatore = GET_SEPARATORE()
                 SostituisciStringa(stringa_al_secondo, ".", separatore)
                 h = h & stringa_al_secondo & " ; "
@@ -1182,8 +1182,8 @@ Public Class LogClass
         ' stampa_scale added, which walks the same windows and columns in the same order.
         CHprjVAr_actual_num = -1
         For finestra = primafinestra To ultimafinestra
-            If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(finestra).Loaded And (W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(finestra).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
-                If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(finestra).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(finestra).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
+            If MelriZaCommonModule.FormStates(finestra).Loaded And (MelriZaCommonModule.FormStates(finestra).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
+                If MelriZaCommonModule.ItemControllers(finestra).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not MelriZaCommonModule.ItemControllers(finestra).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
 
                     'valutazione colonne differenziate ColonneDifferentiGrafici
                     For cp = 1 To UBound(ColonneDifferentiGrafici)
@@ -1281,52 +1281,52 @@ Public Class LogClass
                             ' UBound fails on an unallocated array, so LogTriggerTimeTicks must
                             ' exist before the first edge.
                             ReDim Preserve MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks) + 1)
-                            MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks)) = ApplicationState.LogService.TicksToMilliseconds(dataMisura.Ticks)
+                            MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks)) = LogService.TicksToMilliseconds(dataMisura.Ticks)
                             caso2 = True
-                            ApplicationState.LogService.SetTriggerLoggingState(CurCondVal, MYLOGMODE)
+                            LogService.SetTriggerLoggingState(CurCondVal, MYLOGMODE)
                             CondizionetriggerPerLoggare_memorizzata = CurCondVal
                         End If
                     Else
                         If CondizionetriggerPerLoggare_memorizzata Then 'PER TRIGGER MODE
                             ReDim Preserve MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks) + 1)
-                            MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks)) = ApplicationState.LogService.TicksToMilliseconds(dataMisura.Ticks)
+                            MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks)) = LogService.TicksToMilliseconds(dataMisura.Ticks)
                             caso2 = True
-                            ApplicationState.LogService.SetTriggerLoggingState(CurCondVal, MYLOGMODE)
+                            LogService.SetTriggerLoggingState(CurCondVal, MYLOGMODE)
                             CondizionetriggerPerLoggare_memorizzata = CurCondVal
                         End If
                     End If
                 Else
                     ' Without a trigger, the reported state is always logging.
-                    ApplicationState.LogService.SetTriggerLoggingState(True, MYLOGMODE)
+                    LogService.SetTriggerLoggingState(True, MYLOGMODE)
                 End If
             Case LogModeEnum.FIXEDAREA
                 If triggerModeLogging.Enabled Then
                     If CurCondVal Then
                         If Not (CondizionetriggerPerLoggare_memorizzata) Then 'PER TRIGGER MODE
                             ReDim Preserve MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks) + 1)
-                            MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks)) = ApplicationState.LogService.TicksToMilliseconds(dataMisura.Ticks)
+                            MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks)) = LogService.TicksToMilliseconds(dataMisura.Ticks)
                             caso2 = True
-                            ApplicationState.LogService.SetTriggerLoggingState(CurCondVal, MYLOGMODE)
+                            LogService.SetTriggerLoggingState(CurCondVal, MYLOGMODE)
                             CondizionetriggerPerLoggare_memorizzata = CurCondVal
                         End If
                     Else
                         If CondizionetriggerPerLoggare_memorizzata Then 'PER TRIGGER MODE
                             ReDim Preserve MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks) + 1)
-                            MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks)) = ApplicationState.LogService.TicksToMilliseconds(dataMisura.Ticks)
+                            MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks(UBound(MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).LogTriggerTimeTicks)) = LogService.TicksToMilliseconds(dataMisura.Ticks)
                             caso2 = True
-                            ApplicationState.LogService.SetTriggerLoggingState(CurCondVal, MYLOGMODE)
+                            LogService.SetTriggerLoggingState(CurCondVal, MYLOGMODE)
                             CondizionetriggerPerLoggare_memorizzata = CurCondVal
                         End If
                     End If
                 Else
-                    ApplicationState.LogService.SetTriggerLoggingState(True, MYLOGMODE)
+                    LogService.SetTriggerLoggingState(True, MYLOGMODE)
                 End If
             Case LogModeEnum.MANUAL
         End Select
 
         ' The MARKER column is always last and is 1 only in GENERAL mode while the marker is
         ' active.
-        If ApplicationState.LogService.MarkerActive And MYLOGMODE = LogModeEnum.GENERAL Then
+        If LogService.MarkerActive And MYLOGMODE = LogModeEnum.GENERAL Then
             CHprjVAr_actual_num += 1
             MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).Temp_ValoriDECU(CHprjVAr_actual_num) = 1
             MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).Temp_ValoriL(CHprjVAr_actual_num) = CULng(1)
@@ -1355,8 +1355,8 @@ Public Class LogClass
     ''' </summary>
     Private Function AnyLoggedChannelRead(primafinestra As Integer, ultimafinestra As Integer) As Boolean
         For finestra As Integer = primafinestra To ultimafinestra
-            If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(finestra).Loaded And (W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(finestra).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
-                If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(finestra).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(finestra).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
+            If MelriZaCommonModule.FormStates(finestra).Loaded And (MelriZaCommonModule.FormStates(finestra).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
+                If MelriZaCommonModule.ItemControllers(finestra).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not MelriZaCommonModule.ItemControllers(finestra).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
                     For cp As Integer = 1 To UBound(ColonneDifferentiGrafici)
                         Dim idControllo As Integer = ColonneDifferentiGrafici(cp, 1)
                         Dim finestraColonna As Integer = ColonneDifferentiGrafici(cp, 2)
@@ -1395,7 +1395,7 @@ Public Class LogClass
             ' Post-trigger tail: rows keep being accepted for triggerModeLogging_sAfter seconds
             ' after the last row that met the condition. Example: sAfter = 5, last good row at
             ' 99.8 s and this row at 104.5 s give 4700 ms, which is within 5000 ms.
-            diff = ApplicationState.LogService.TicksToMilliseconds(rigaValori.Tempo_Date.Ticks) - ApplicationState.LogService.TicksToMilliseconds(triggerModeLogging_LastGoodResultTime.Ticks)
+            diff = LogService.TicksToMilliseconds(rigaValori.Tempo_Date.Ticks) - LogService.TicksToMilliseconds(triggerModeLogging_LastGoodResultTime.Ticks)
             If diff <= triggerModeLogging_sAfter * 1000 Then
                 Log_Sample_Pool_Valid = True
             End If
@@ -1421,8 +1421,8 @@ Public Class LogClass
                         End If
                         ' Only rows newer than the last written one are replayed, so nothing
                         ' already in the file is repeated or written out of order.
-                        If ApplicationState.LogService.TicksToMilliseconds(ManualModeFIFO_Acquisizioni_logger_Buffer(icount_MANUAL_FIFO).Tempo_Date.Ticks) > ApplicationState.LogService.TicksToMilliseconds(Lora_dataUltimoDatoLogSuFile.Ticks) Then
-                            If (LogRows = 0 Or ApplicationState.LogService.TicksToMilliseconds(ManualModeFIFO_Acquisizioni_logger_Buffer(icount_MANUAL_FIFO).Tempo_Date.Ticks) - ApplicationState.LogService.TicksToMilliseconds(Lora_dataUltimoDatoLogSuFile.Ticks) >= intervallo_usato) Then
+                        If LogService.TicksToMilliseconds(ManualModeFIFO_Acquisizioni_logger_Buffer(icount_MANUAL_FIFO).Tempo_Date.Ticks) > LogService.TicksToMilliseconds(Lora_dataUltimoDatoLogSuFile.Ticks) Then
+                            If (LogRows = 0 Or LogService.TicksToMilliseconds(ManualModeFIFO_Acquisizioni_logger_Buffer(icount_MANUAL_FIFO).Tempo_Date.Ticks) - LogService.TicksToMilliseconds(Lora_dataUltimoDatoLogSuFile.Ticks) >= intervallo_usato) Then
                                 'considero come buona la prima acquisizione o quelle che seguono a patto che dopo la prima sia trascorso almeno il tempo LogTime
                                 ETLLogPrintLine(FileNumber, ManualModeFIFO_Acquisizioni_logger_Buffer(icount_MANUAL_FIFO))
                                 MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).WriteBinaryDataToCurrentPart(ManualModeFIFO_Acquisizioni_logger_Buffer(icount_MANUAL_FIFO))
@@ -1451,7 +1451,7 @@ Public Class LogClass
                         End If
                         ' LogRows = 0 lets the first row through without looking at
                         ' Lora_dataUltimoDatoLogSuFile, which Gestione_Log_Start does not reset.
-                        If (LogRows = 0 Or ApplicationState.LogService.TicksToMilliseconds(ManualModeFIFO_Log_Row_Buffer(icount_MANUAL_FIFO).Tempo_Date.Ticks) - ApplicationState.LogService.TicksToMilliseconds(Lora_dataUltimoDatoLogSuFile.Ticks) >= intervallo_usato) Then
+                        If (LogRows = 0 Or LogService.TicksToMilliseconds(ManualModeFIFO_Log_Row_Buffer(icount_MANUAL_FIFO).Tempo_Date.Ticks) - LogService.TicksToMilliseconds(Lora_dataUltimoDatoLogSuFile.Ticks) >= intervallo_usato) Then
                             'attenzione che i pacchetti vengono accettati se uguali o piu' recenti dell'ultimo accettato
                             ETLLogPrintLine(FileNumber, ManualModeFIFO_Log_Row_Buffer(icount_MANUAL_FIFO))
                             MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).WriteBinaryDataToCurrentPart(ManualModeFIFO_Log_Row_Buffer(icount_MANUAL_FIFO))
@@ -1480,7 +1480,7 @@ Public Class LogClass
             ' A trigger edge forces the row out even when the interval has not elapsed, so the
             ' edge time appears in the file. Example: interval 1000 ms, last row at 10.0 s, edge
             ' at 10.3 s: the 10.3 s row is still written.
-            If LogRows = 0 Or ApplicationState.LogService.TicksToMilliseconds(rigaValori.Tempo_Date.Ticks) - ApplicationState.LogService.TicksToMilliseconds(Lora_dataUltimoDatoLogSuFile.Ticks) >= intervallo_usato Or fronteTrigger Then
+            If LogRows = 0 Or LogService.TicksToMilliseconds(rigaValori.Tempo_Date.Ticks) - LogService.TicksToMilliseconds(Lora_dataUltimoDatoLogSuFile.Ticks) >= intervallo_usato Or fronteTrigger Then
                 'attenzione che i pacchetti vengono accettati se uguali o piu' recenti dell'ultimo accettato
                 ETLLogPrintLine(FileNumber, rigaValori)
                 MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).WriteBinaryDataToCurrentPart(rigaValori)
@@ -1499,11 +1499,11 @@ Public Class LogClass
             ' so it can be written once the trigger fires.
             ManualModeFIFO_Log_Row_Buffer.Insert(0, rigaValori)
             'memorizza solo le righe entro il tempo di pre-trigger
-            Dim start_time As Double = ApplicationState.LogService.TicksToMilliseconds(rigaValori.Tempo_Date.Ticks) - (triggerModeLogging_sBefore * 1000)
+            Dim start_time As Double = LogService.TicksToMilliseconds(rigaValori.Tempo_Date.Ticks) - (triggerModeLogging_sBefore * 1000)
             Dim cst As Integer = ManualModeFIFO_Log_Row_Buffer.Count
             For icountrigg As Integer = cst - 1 To 0 Step -1
                 Dim datacorrentemisura As acquisizione = ManualModeFIFO_Log_Row_Buffer(icountrigg)
-                If ApplicationState.LogService.TicksToMilliseconds(datacorrentemisura.Tempo_Date.Ticks) < start_time Then
+                If LogService.TicksToMilliseconds(datacorrentemisura.Tempo_Date.Ticks) < start_time Then
                     ManualModeFIFO_Log_Row_Buffer.RemoveAt(icountrigg)
                 End If
             Next
@@ -1543,8 +1543,8 @@ Public Class LogClass
 
         Dim payload10 As Boolean
         For finestra = primafinestra To ultimafinestra
-            If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(finestra).Loaded And (W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(finestra).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
-                If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(finestra).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(finestra).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
+            If MelriZaCommonModule.FormStates(finestra).Loaded And (MelriZaCommonModule.FormStates(finestra).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
+                If MelriZaCommonModule.ItemControllers(finestra).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not MelriZaCommonModule.ItemControllers(finestra).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
                     For indiceColonna = 1 To UBound(ColonneDifferentiGrafici, 1)
                         idControllo = ColonneDifferentiGrafici(indiceColonna, 1)
                         finestraColonna = ColonneDifferentiGrafici(indiceColonna, 2)
@@ -1552,7 +1552,7 @@ Public Class LogClass
                             Dim cx As CtrlWinClass = App.DeviceStatus.CalibrationTools.FindControlById(finestraColonna, idControllo, payload10)
                             Dim nomeDevice As String = IO.Path.GetFileNameWithoutExtension(cx.DbMisBase_get())
                             Dim canaleValido As Boolean = False
-                            canaleValido = ApplicationState.LogService.IsControlLoggable(cx, False, False)
+                            canaleValido = LogService.IsControlLoggable(cx, False, False)
                             If canaleValido Then
                                 ' Type 11 always uses its custom title.
                                 If cx.tipo = 11 Then
@@ -1568,7 +1568,7 @@ Public Class LogClass
                                 ' Semicolons separate columns, so they are replaced inside names.
                                 SostituisciStringa(nomeCanale, ";", SemicolonReplacement)
                                 intestazioneRiga = intestazioneRiga & nomeCanale & " ; "
-                                idcanRiga = idcanRiga & Trim(Str(AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(cx.DbMisBasePuro_get()).AskBaseCANId_Application_IDEFI)) & " ; "
+                                idcanRiga = idcanRiga & Trim(Str(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(cx.DbMisBasePuro_get()).AskBaseCANId_Application_IDEFI)) & " ; "
                                 ' Units are written only when UMisEn is set; otherwise an empty
                                 ' cell keeps the columns aligned.
                                 If cx.UMisEn <> 0 Then
@@ -1617,14 +1617,14 @@ Public Class LogClass
         Dim conteggioControlli As Integer
         Dim riga As DataRow
         For finestra = primafinestra To ultimafinestra
-            If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(finestra).Loaded And (W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(finestra).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
-                If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(finestra).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(finestra).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
+            If MelriZaCommonModule.FormStates(finestra).Loaded And (MelriZaCommonModule.FormStates(finestra).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
+                If MelriZaCommonModule.ItemControllers(finestra).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not MelriZaCommonModule.ItemControllers(finestra).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
                     For indiceColonna = 1 To UBound(ColonneDifferentiGrafici, 1)
                         idControllo = ColonneDifferentiGrafici(indiceColonna, 1)
                         finestraColonna = ColonneDifferentiGrafici(indiceColonna, 2)
                         If finestraColonna = finestra Then
                             Dim cx As CtrlWinClass = App.DeviceStatus.CalibrationTools.FindControlById(finestraColonna, idControllo, payload10)
-                            If cx.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.IsGridVisible) = 0 Then ritorno = False
+                            If cx.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = 0 Then ritorno = False
                             Dim minimo As Double = cx.DtbLimMinimum_ING_scaled
                             Dim massimo As Double = cx.DtbLimMaximum_ING_scaled
                             ' Snapshots use the chart limits instead of the database limits.
@@ -1633,7 +1633,7 @@ Public Class LogClass
                                 massimo = cx.Custom_TEXTCONTROL_LimMaximum_ING_scaled
                             End If
                             Dim canaleValido As Boolean = False
-                            canaleValido = ApplicationState.LogService.IsControlLoggable(cx, False, False)
+                            canaleValido = LogService.IsControlLoggable(cx, False, False)
                             If canaleValido Then
                                 conteggioControlli += 1
                                 ' CurrentPartControls follows the same order as Channels.
@@ -1701,10 +1701,10 @@ Public Class LogClass
                                         Case Else
                                             scala = New ScaleConverter
                                             tipoScala = "N"
-                                            MinMaxIngCalcolato(scala, cx.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.IsGridVisible), 0, IsSigned(cx.CustomConversionANDType), IsFloat(cx.DtbELFVarType), minimo, massimo, 0, 0)
+                                            MinMaxIngCalcolato(scala, cx.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), 0, IsSigned(cx.CustomConversionANDType), IsFloat(cx.DtbELFVarType), minimo, massimo, 0, 0)
                                     End Select
-                                    dimensione = cx.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.IsGridVisible)
-                                    dimensioneStr = CStr(cx.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.IsGridVisible))
+                                    dimensione = cx.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)
+                                    dimensioneStr = CStr(cx.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible))
                                     valoreSigned = IsSigned(cx.CustomConversionANDType)
                                     If cx.UMisEn <> 0 Then
                                         Dim testoAusiliario As String = cx.CustomAuxiliaryText
@@ -1750,7 +1750,7 @@ Public Class LogClass
                                 riga("Size") = dimensione
                                 riga("Minimum") = minimo
                                 riga("Maximum") = massimo
-                                riga("EFIID") = AppContext.AppContext.CommChannels(0).ECTCommObj.DevIDVAR(cx.DbMisBasePuro_get()).AskBaseCANId_Application_IDEFI
+                                riga("EFIID") = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(cx.DbMisBasePuro_get()).AskBaseCANId_Application_IDEFI
                                 riga("IsNumeric") = True
                                 riga("IsFloat") = valoreFloat
                                 riga("DataRecordCount") = 0
@@ -1813,8 +1813,8 @@ Public Class LogClass
         Dim payload10 As Boolean
         Dim conteggioControlli As Integer
         For finestra = primafinestra To ultimafinestra
-            If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(finestra).Loaded And (W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.FormStates(finestra).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
-                If W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(finestra).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.ItemControllers(finestra).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
+            If MelriZaCommonModule.FormStates(finestra).Loaded And (MelriZaCommonModule.FormStates(finestra).LogEnable Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Then
+                If MelriZaCommonModule.ItemControllers(finestra).DataRight_LogSignalStripChart And (MYLOGMODE = LogModeEnum.FIXEDAREA Or MYLOGMODE = LogModeEnum.STRIPCHARTSNAPSHOT) Or Not MelriZaCommonModule.ItemControllers(finestra).DataRight_LogSignalStripChart And Not (MYLOGMODE = LogModeEnum.FIXEDAREA) Then
                     For indiceColonna = 1 To UBound(ColonneDifferentiGrafici, 1)
                         idControllo = ColonneDifferentiGrafici(indiceColonna, 1)
                         finestraColonna = ColonneDifferentiGrafici(indiceColonna, 2)
@@ -1827,7 +1827,7 @@ Public Class LogClass
                                 massimo = cx.Custom_TEXTCONTROL_LimMaximum_ING_scaled
                             End If
                             Dim canaleValido As Boolean = False
-                            canaleValido = ApplicationState.LogService.IsControlLoggable(cx, False, False)
+                            canaleValido = LogService.IsControlLoggable(cx, False, False)
                             If canaleValido Then
                                 conteggioControlli += 1
                                 MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).CurrentPartControls(conteggioControlli - 1) = cx
@@ -1847,7 +1847,7 @@ Public Class LogClass
                                     Case Else
                                         scala = New ScaleConverter
                                         tipoScala = "N"
-                                        MinMaxIngCalcolato(scala, cx.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.DisplayGlobals.IsGridVisible), 0, IsSigned(cx.CustomConversionANDType), IsFloat(cx.DtbELFVarType), minimo, massimo, 0, 0)
+                                        MinMaxIngCalcolato(scala, cx.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), 0, IsSigned(cx.CustomConversionANDType), IsFloat(cx.DtbELFVarType), minimo, massimo, 0, 0)
                                 End Select
                                 Try
                                     MyLOGSESSION.SessionParts(MyLOGSESSION.Sessione_ParteCorrente).Channels.Rows(indiceColonna - 1)("Minimum") = minimo
@@ -1912,8 +1912,8 @@ Public Class LogClass
         OneSingleRow = False
         SezioneLog = SezioneLog_in
         CondizionetriggerPerLoggare_memorizzata = False
-        triggerModeLogging = New CalculatedChannel(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).ECTCommObj, AppContext.AppContext.RemoteDeviceManager, ClientHelpers.ClientUtilityModule.DeviceKeyList)
-        triggerModeAlternativeInterval = New CalculatedChannel(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommChannels(0).ECTCommObj, AppContext.AppContext.RemoteDeviceManager, ClientHelpers.ClientUtilityModule.DeviceKeyList)
+        triggerModeLogging = New CalculatedChannel(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.RemoteDeviceManager, ClientHelpers.ClientUtilityModule.DeviceKeyList)
+        triggerModeAlternativeInterval = New CalculatedChannel(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.RemoteDeviceManager, ClientHelpers.ClientUtilityModule.DeviceKeyList)
     End Sub
     ''' <summary>
     ''' Disposes the session and clears the row buffers once; later calls do nothing.

@@ -14,7 +14,7 @@ Partial Public Class frmLog
     Private Sub LoadLogForm(ByVal sender As Object, ByVal e As System.EventArgs)
 
         'Carica lingua
-        Carico_lingua_form(AppContext.AppContext.LanguageOption, OperatorName, Me, "frmLog", True)
+        Carico_lingua_form(AppContext.AppContext.LanguageData, OperatorName, Me, "frmLog", True)
         Call ATTIVA_CFG_LOG()
 
         Dim cn_table As String = ""
@@ -23,7 +23,7 @@ Partial Public Class frmLog
         Select Case _currentLog.MYLOGMODE
 
             Case LogModeEnum.GENERAL, LogModeEnum.ONE
-                ApplicationState.LogService.ABILITA_CFG_LOG = True
+                LogService.ABILITA_CFG_LOG = True
                 MarkerGroup.Visible = True
                 ActivationGroup.Visible = True
                 WriteSpeedGroup.Visible = True
@@ -38,7 +38,7 @@ Partial Public Class frmLog
                 TargetHeight = MainLayout.Height + 50
                 Me.Height = TargetHeight
             Case LogModeEnum.FIXEDAREA
-                ApplicationState.LogService.ABILITA_CFG_LOG = True
+                LogService.ABILITA_CFG_LOG = True
                 MarkerGroup.Visible = False
                 ActivationGroup.Visible = True
                 WriteSpeedGroup.Visible = True
@@ -54,7 +54,7 @@ Partial Public Class frmLog
                 Me.Height = TargetHeight
             Case Else
 
-                ApplicationState.LogService.ABILITA_CFG_LOG = False
+                LogService.ABILITA_CFG_LOG = False
                 MarkerGroup.Visible = False
                 ActivationGroup.Visible = False
                 WriteSpeedGroup.Visible = False
@@ -113,8 +113,8 @@ Partial Public Class frmLog
         For Each NomeDelDevice In NomiDeviceDellaSchermataCorrente
             ' Each suggestion is a template "{ NAME , [placeholder] }", and the user must replace
             ' the translated placeholder with a channel.
-            ConditionTextBox.AutoCompleteCustomSource.Add("{ " & NomeDelDevice & " , [" & AppContext.AppContext.GetTranslation("frmLog", "SUGGESTEDCHANNEL", Nothing) & "] }")
-            ConditionResultTextBoxAlternativeInterval.AutoCompleteCustomSource.Add("{ " & NomeDelDevice & " , [" & AppContext.AppContext.GetTranslation("frmLog", "SUGGESTEDCHANNEL", Nothing) & "] }")
+            ConditionTextBox.AutoCompleteCustomSource.Add("{ " & NomeDelDevice & " , [" & AppContext.AppContext.LoadPhrase("frmLog", "SUGGESTEDCHANNEL", Nothing) & "] }")
+            ConditionResultTextBoxAlternativeInterval.AutoCompleteCustomSource.Add("{ " & NomeDelDevice & " , [" & AppContext.AppContext.LoadPhrase("frmLog", "SUGGESTEDCHANNEL", Nothing) & "] }")
         Next
         ConditionTextBox.AutoCompleteMode = Windows.Forms.AutoCompleteMode.Suggest
         ConditionResultTextBoxAlternativeInterval.AutoCompleteMode = Windows.Forms.AutoCompleteMode.Suggest
@@ -127,8 +127,8 @@ Partial Public Class frmLog
         AbilitaDisabilitaAlternateInteval()
 
         'Using tooltip in sw
-        HintToolTip().SetToolTip(ConditionTextBox, AppContext.AppContext.GetTranslation("ToolTip", "LOGTRIGGERCONDITION", Nothing))
-        HintToolTip().SetToolTip(ConditionTextBoxAlternativeInterval, AppContext.AppContext.GetTranslation("ToolTip", "ALTERNATIVEINTERVALTRIGGERCONDITION", Nothing))
+        HintToolTip().SetToolTip(ConditionTextBox, AppContext.AppContext.LoadPhrase("ToolTip", "LOGTRIGGERCONDITION", Nothing))
+        HintToolTip().SetToolTip(ConditionTextBoxAlternativeInterval, AppContext.AppContext.LoadPhrase("ToolTip", "ALTERNATIVEINTERVALTRIGGERCONDITION", Nothing))
 
         Dim result As String = ""
         ' This is the fallback folder in the data directory's USER\<device>.USR.
@@ -144,7 +144,7 @@ Partial Public Class frmLog
         _logDirectory = Dir_Path
         RinfrescaOutputdirectoryValue(_logDirectory)
 
-        MarkerColorPreview.BackColor = GetNETColorFromInt(ApplicationState.LogService.LOG_Marker_color)
+        MarkerColorPreview.BackColor = GetNETColorFromInt(LogService.LOG_Marker_color)
 
 
         ' When the display is frozen, settings are saved as soon as the form loads, without

@@ -27,7 +27,7 @@ Partial Public Class frmProperties
         Dim int As Integer = 0
         ' This check comes before the guard flag is set, so leaving here never leaves
         ' _isValidating stuck at True.
-        If W7kHE9rWcbWLx9JQ3mTM.AppState.ItemControllers(FormController.ActiveControl.windowindex).GetNestingLevel() > 1 Then
+        If MelriZaCommonModule.ItemControllers(FormController.ActiveControl.windowindex).GetNestingLevel() > 1 Then
             Exit Sub
         End If
         ' A nested call returns at once while this one is running. After this point every exit
@@ -64,7 +64,7 @@ Partial Public Class frmProperties
                             ' 255 gives "0xFF". A type not listed here writes an empty string.
                             action = "*" & Trim(Str(FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex))
                         Case 1
-                            action = "0x" & Hex(FormController.ActiveControl.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).ReadOnlyAddressValue)
+                            action = "0x" & Hex(FormController.ActiveControl.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue)
                         Case 3
                             action = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
                     End Select
@@ -132,7 +132,7 @@ Partial Public Class frmProperties
                         Case 2
                             action = "*" & Trim(Str(FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex))
                         Case 1
-                            action = "0x" & Hex(FormController.ActiveControl.VarAddressAndSize.VarSource.FullAddressProperty(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible).ReadOnlyAddressValue)
+                            action = "0x" & Hex(FormController.ActiveControl.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue)
                         Case 3
                             action = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
                     End Select
@@ -146,7 +146,7 @@ Partial Public Class frmProperties
                 ' The length must be between 1 and 1024. Anything outside that, including a failed
                 ' parse, is restored from CustomSize. campo_ok is not consulted.
                 If MaxCharNumber < 1 Or MaxCharNumber > 1024 Then
-                    Me._mainGrid.Rows(5).Cells(Me.ErrIndex).Value = Trim(Str(FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.AppState.IsGridVisible)))
+                    Me._mainGrid.Rows(5).Cells(Me.ErrIndex).Value = Trim(Str(FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)))
                     GoTo hail
                 End If
 
@@ -186,8 +186,8 @@ Partial Public Class frmProperties
 
                 ' Structural min and max converted to engineering units. Row 3 holds the minimum,
                 ' row 5 the maximum and row 7 the default.
-                Dim v1 As Double = AppContext.RemoteDevice(0).ECTCommObj.Bintoing_X(AppContext.RemoteDevice(0).ECTCommObj.ForcePositive(FormController.ActiveControl.PotMinStrutturale_ING_scaled, FormController.ActiveControl), FormController.ActiveControl)
-                Dim v2 As Double = AppContext.RemoteDevice(0).ECTCommObj.Bintoing_X(AppContext.RemoteDevice(0).ECTCommObj.ForcePositive(FormController.ActiveControl.PotMaxStrutturale_ING_scaled, FormController.ActiveControl), FormController.ActiveControl)
+                Dim v1 As Double = AppContext.Devices(0).ECTCommObj.Bintoing_X(AppContext.Devices(0).ECTCommObj.ForcePositive(FormController.ActiveControl.PotMinStrutturale_ING_scaled, FormController.ActiveControl), FormController.ActiveControl)
+                Dim v2 As Double = AppContext.Devices(0).ECTCommObj.Bintoing_X(AppContext.Devices(0).ECTCommObj.ForcePositive(FormController.ActiveControl.PotMaxStrutturale_ING_scaled, FormController.ActiveControl), FormController.ActiveControl)
 
 
                 ' Val always takes "." as the decimal separator, whatever the culture. That is why
@@ -235,9 +235,9 @@ Partial Public Class frmProperties
         ' The cell value is used directly as a Boolean. When it is set, the stored defaults
         ' overwrite both the control's custom fields and the grid cells.
         If Me._mainGrid.Rows(2).Cells(Me.ErrIndex).Value Then
-            FormController.ActiveControl.CustomTitle = FormController.ActiveControl.DtbTitle(W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel)
+            FormController.ActiveControl.CustomTitle = FormController.ActiveControl.DtbTitle(MelriZaCommonModule.ThresholdLevel)
             Me._mainGrid.Rows(8).Cells(Me.ErrIndex).Value = FormController.ActiveControl.CustomTitle
-            FormController.ActiveControl.CustomDescription = FormController.ActiveControl.DtbDescription(W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel)
+            FormController.ActiveControl.CustomDescription = FormController.ActiveControl.DtbDescription(MelriZaCommonModule.ThresholdLevel)
             Me._mainGrid.Rows(10).Cells(Me.ErrIndex).Value = FormController.ActiveControl.CustomDescription
             Me._scalingGrid.Rows(2).Cells(Me.ErrIndex).Value = NUM_to_STRINGA_decimali_significativi(FormController.ActiveControl.DtbScaling.G1, 10, ".")
             Me._scalingGrid.Rows(6).Cells(Me.ErrIndex).Value = NUM_to_STRINGA_decimali_significativi(FormController.ActiveControl.DtbScaling.G2, 10, ".")
@@ -258,18 +258,18 @@ Partial Public Class frmProperties
 
             ' Grids that are Nothing are skipped.
             If Not Me._appearanceGrid Is Nothing Then
-                FormController.ActiveControl.CustomTitleForeColor = W7kHE9rWcbWLx9JQ3mTM.AppState.PageWidth
+                FormController.ActiveControl.CustomTitleForeColor = MelriZaCommonModule.PageWidth
                 Me._appearanceGrid.Rows(7).Cells(Me.ErrIndex).Style.BackColor = GetNETColorFromInt(FormController.ActiveControl.CustomTitleForeColor)
-                FormController.ActiveControl.CustomTitleBackColor = W7kHE9rWcbWLx9JQ3mTM.AppState.PageHeight
+                FormController.ActiveControl.CustomTitleBackColor = MelriZaCommonModule.PageHeight
                 Me._appearanceGrid.Rows(9).Cells(Me.ErrIndex).Style.BackColor = GetNETColorFromInt(FormController.ActiveControl.CustomTitleBackColor)
-                FormController.ActiveControl.CustomValueForecolor = W7kHE9rWcbWLx9JQ3mTM.AppState.MarginLeft
+                FormController.ActiveControl.CustomValueForecolor = MelriZaCommonModule.MarginLeft
                 Me._appearanceGrid.Rows(3).Cells(Me.ErrIndex).Style.BackColor = GetNETColorFromInt(FormController.ActiveControl.CustomValueForecolor)
-                FormController.ActiveControl.CustomValueBackcolor = W7kHE9rWcbWLx9JQ3mTM.AppState.MarginTop
+                FormController.ActiveControl.CustomValueBackcolor = MelriZaCommonModule.MarginTop
                 Me._appearanceGrid.Rows(5).Cells(Me.ErrIndex).Style.BackColor = GetNETColorFromInt(FormController.ActiveControl.CustomValueBackcolor)
             End If
 
             If Not Me.dgwLimits Is Nothing Then
-                Dim cifre As Integer = AppContext.RemoteDevice(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(FormController.ActiveControl, AppContext.RemoteDevice(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get).ElfOriented)
+                Dim cifre As Integer = AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(FormController.ActiveControl, AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get).ElfOriented)
                 FormController.ActiveControl.CustomDatoDefaultInBinario_positivo = FormController.ActiveControl.DtbDatoDefaultInBinario_positivo
                 ' This conversion uses the CustomScaling and CustomConversionANDType assigned
                 ' above. Moving it before those lines would convert with the old custom settings.

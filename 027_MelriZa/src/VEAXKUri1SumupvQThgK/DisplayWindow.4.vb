@@ -1,13 +1,11 @@
 Imports MelriZa
 
 Namespace VEAXKUri1SumupvQThgK
-Partial Friend Class DisplayWindow
+Partial Friend Class DisplayController
     Public PageKey As String
-    Dim _dirtyMarker As String
     Public WindowIcon As Icon
 
     Dim _hasPendingRedraw As Boolean
-    Dim RefreshTimer As System.Windows.Forms.Timer
     Dim _fallbackVisible As Boolean
 
     'ContentPanel rappresenta il riferimento alla form collocata all'interno della child
@@ -19,7 +17,6 @@ Partial Friend Class DisplayWindow
     'ChildForm rappresenta il riferimento alla child form
 
     Dim _closeButton As Button
-    Public EditorsByKey As Dictionary(Of String, ValueWriterClass)
 
     Public Event BarCloseRequested As BarCallback
 
@@ -29,7 +26,7 @@ Partial Friend Class DisplayWindow
         ' ChildForm must be a ChildForm_NATIVE or a ChildForm_METRO to match IsMetroStyle, or
         ' these casts throw.
         If ChildForm IsNot Nothing Then
-            If Not CalibrationData.ActiveWindowProvider.IsMetroStyle Then
+            If Not ActiveWindowProvider.IsMetroStyle Then
                 ' The form is hidden before it is moved and sized, so when hidden is True it stays
                 ' hidden after this call.
                 CType(ChildForm, ChildForm_NATIVE).Visible = False
@@ -78,7 +75,7 @@ Partial Friend Class DisplayWindow
         End If
         RefreshLayoutForMode(False)
         If ChildForm IsNot Nothing Then
-            If Not CalibrationData.ActiveWindowProvider.IsMetroStyle Then
+            If Not ActiveWindowProvider.IsMetroStyle Then
                 ' Handlers are added on every call. Calling this twice subscribes twice.
                 AddHandler CType(ChildForm, ChildForm_NATIVE).ResizeBegin, AddressOf OnActivated
                 AddHandler CType(ChildForm, ChildForm_NATIVE).Move, AddressOf OnHostResized
@@ -99,7 +96,7 @@ Partial Friend Class DisplayWindow
     Public Property Shown As Boolean
         Get
             If ChildForm IsNot Nothing Then
-                If Not CalibrationData.ActiveWindowProvider.IsMetroStyle Then
+                If Not ActiveWindowProvider.IsMetroStyle Then
                     Return CType(ChildForm, ChildForm_NATIVE).Visible
                 Else
                     Return CType(ChildForm, ChildForm_METRO).Visible
@@ -113,7 +110,7 @@ Partial Friend Class DisplayWindow
         End Get
         Set(ByVal value As Boolean)
             If ChildForm IsNot Nothing Then
-                If Not CalibrationData.ActiveWindowProvider.IsMetroStyle Then
+                If Not ActiveWindowProvider.IsMetroStyle Then
                     CType(ChildForm, ChildForm_NATIVE).Visible = value
                     If value Then CType(ChildForm, ChildForm_NATIVE).BringToFront()
                 Else
@@ -130,7 +127,7 @@ Partial Friend Class DisplayWindow
     Public Property ContentEnabled As Boolean
         Get
             If ChildForm IsNot Nothing Then
-                If Not CalibrationData.ActiveWindowProvider.IsMetroStyle Then
+                If Not ActiveWindowProvider.IsMetroStyle Then
                     Return CType(ChildForm, ChildForm_NATIVE).Enabled
                 Else
                     Return CType(ChildForm, ChildForm_METRO).Enabled
@@ -144,7 +141,7 @@ Partial Friend Class DisplayWindow
         End Get
         Set(ByVal value As Boolean)
             If ChildForm IsNot Nothing Then
-                If Not CalibrationData.ActiveWindowProvider.IsMetroStyle Then
+                If Not ActiveWindowProvider.IsMetroStyle Then
                     CType(ChildForm, ChildForm_NATIVE).Enabled = value
                 Else
                     CType(ChildForm, ChildForm_METRO).Enabled = value
@@ -157,7 +154,7 @@ Partial Friend Class DisplayWindow
 
     Public Sub CloseWindow()
         If ChildForm IsNot Nothing Then
-            If Not CalibrationData.ActiveWindowProvider.IsMetroStyle Then
+            If Not ActiveWindowProvider.IsMetroStyle Then
                 CType(ChildForm, ChildForm_NATIVE).Close()
             Else
                 CType(ChildForm, ChildForm_METRO).Close()
@@ -165,16 +162,16 @@ Partial Friend Class DisplayWindow
         ElseIf _fallbackScreen IsNot Nothing Then
             Dim foundBar As DevComponents.DotNetBar.Bar = Nothing
             ' The Exit For below leaves only the items loop. The bar and container loops keep
-            ' going, so if several Document bars hold this WindowIndex, the last one found is the
+            ' going, so if several Document bars hold this FormIndex, the last one found is the
             ' one closed.
-            For Each container As UserControlTabContainer In W7kHE9rWcbWLx9JQ3mTM.GlobalState.TabContainers
+            For Each container As UserControlTabContainer In MelriZaCommonModule.TabContainers
                 For Each dockBar As DevComponents.DotNetBar.Bar In container.GetBarManager().Bars
                     If dockBar.DockSide = DevComponents.DotNetBar.eDockSide.Document Then
                         For Each item As DevComponents.DotNetBar.BaseItem In dockBar.Items
                             ' Every item in a Document bar must be a DockContainerItem whose
                             ' Control is a ScreenContent, otherwise the cast throws.
                             Dim index As Integer = CType(CType(item, DevComponents.DotNetBar.DockContainerItem).Control, ScreenContent).GetwindowIndex()
-                            If index = WindowIndex Then
+                            If index = FormIndex Then
                                 Try
                                     foundBar = dockBar
                                     Exit For
@@ -209,7 +206,7 @@ Partial Friend Class DisplayWindow
             RemoveHandler ContentPanel.KeyDown, AddressOf HandleKeyDown
             RemoveHandler ContentPanel.KeyUp, AddressOf HandleKeyUp
             RemoveHandler ContentPanel.MouseHover, AddressOf HandleCalibrationMode
-            If Not CalibrationData.ActiveWindowProvider.IsMetroStyle Then
+            If Not ActiveWindowProvider.IsMetroStyle Then
                 RemoveHandler CType(ChildForm, ChildForm_NATIVE).KeyUp, AddressOf HandleKeyUp
                 RemoveHandler CType(ChildForm, ChildForm_NATIVE).KeyDown, AddressOf HandleKeyDown
                 RemoveHandler CType(ChildForm, ChildForm_NATIVE).ResizeBegin, AddressOf OnActivated
@@ -267,16 +264,16 @@ Partial Friend Class DisplayWindow
     Private Sub OnScreenResize(ByVal sender As Object, ByVal e As EventArgs)
         ' A tab page has no ResizeBegin/ResizeEnd, so each resize runs the begin and end handlers
         ' back to back. Form mode wires those to the same two methods.
-        W7kHE9rWcbWLx9JQ3mTM.GlobalState.ItemControllers(WindowIndex).OnActivated(sender, e)
-        W7kHE9rWcbWLx9JQ3mTM.GlobalState.ItemControllers(WindowIndex).OnDeactivated(sender, e)
+        MelriZaCommonModule.ItemControllers(FormIndex).OnActivated(sender, e)
+        MelriZaCommonModule.ItemControllers(FormIndex).OnDeactivated(sender, e)
     End Sub
 
     Public Function ResolveKind() As App.DeviceStatus.CalibrationTools.LoadStatus
         Dim kind As App.DeviceStatus.CalibrationTools.LoadStatus = App.DeviceStatus.CalibrationTools.LoadStatus.None
-        ' Or and And do not short-circuit, so both sides always run and FormStates(WindowIndex)
+        ' Or and And do not short-circuit, so both sides always run and FormStates(FormIndex)
         ' must exist even when the first test fails. In VB a Nothing PageKey also compares equal
         ' to "". The result is Loaded only when RealChild is set.
-        If (W7kHE9rWcbWLx9JQ3mTM.GlobalState.LastErrorCode = 1 Or PageKey = "") And W7kHE9rWcbWLx9JQ3mTM.GlobalState.FormStates(WindowIndex).RealChild Then kind = App.DeviceStatus.CalibrationTools.LoadStatus.Loaded
+        If (MelriZaCommonModule.LastErrorCode = 1 Or PageKey = "") And MelriZaCommonModule.FormStates(FormIndex).RealChild Then kind = App.DeviceStatus.CalibrationTools.LoadStatus.Loaded
         Return kind
     End Function
 
@@ -291,22 +288,22 @@ Partial Friend Class DisplayWindow
 
     Public Sub ApplyIcon()
         If ChildForm IsNot Nothing Then
-            If Not CalibrationData.ActiveWindowProvider.IsMetroStyle Then
-                ' The icon goes to the form held in AppContext.ChildForms at WindowIndex, not to
+            If Not ActiveWindowProvider.IsMetroStyle Then
+                ' The icon goes to the form held in AppContext.ChildForms at FormIndex, not to
                 ' ChildForm itself.
-                CType(AppContext.AppContext.ChildForms(WindowIndex), ChildForm_NATIVE).Icon = WindowIcon
+                CType(AppContext.AppContext.ChildForms(FormIndex), ChildForm_NATIVE).Icon = WindowIcon
             Else
-                CType(AppContext.AppContext.ChildForms(WindowIndex), ChildForm_METRO).Icon = WindowIcon
+                CType(AppContext.AppContext.ChildForms(FormIndex), ChildForm_METRO).Icon = WindowIcon
             End If
         Else
             Try
                 Dim page As UserControlTabContainer = App.DeviceStatus.CalibrationTools.FindPageByKey(PageKey)
                 If page IsNot Nothing Then
-                    Dim dockBar As DevComponents.DotNetBar.Bar = page.GetBarFromWindowIndex(WindowIndex)
+                    Dim dockBar As DevComponents.DotNetBar.Bar = page.GetBarFromWindowIndex(FormIndex)
                     ' The back colour is assigned only when it differs, which avoids a needless
                     ' repaint.
                     If dockBar.BackColor <> SystemColors.Control Then dockBar.BackColor = SystemColors.Control
-                    Dim dockItem As DevComponents.DotNetBar.DockContainerItem = page.GetDockItemFromWindowIndex(WindowIndex)
+                    Dim dockItem As DevComponents.DotNetBar.DockContainerItem = page.GetDockItemFromWindowIndex(FormIndex)
                     dockItem.Icon = WindowIcon
                     dockItem.Refresh()
                 End If
@@ -347,15 +344,15 @@ Partial Friend Class DisplayWindow
         Dim currentColor As Color
         ' With no readable colour on the selection, no dialog is shown.
         If Not TryReadSelectedColor(currentColor) Then Return
-        Dim picker As New ECTColorPicker.Cp(AppContext.AppContext.MenuDataSet, W7kHE9rWcbWLx9JQ3mTM.GlobalState.OperatorName, 200) With {
+        Dim picker As New ECTColorPicker.Cp(AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, 200) With {
             .StartPosition = FormStartPosition.CenterScreen,
-            .HeaderText = CalneZa.EvneZa.GetMenuItem(AppContext.AppContext.MenuDataSet, "frmColorPicker", W7kHE9rWcbWLx9JQ3mTM.GlobalState.OperatorName, "WINNAME", "", Nothing, False),
+            .HeaderText = CalneZa.EvneZa.GetMenuItem(AppContext.AppContext.LanguageData, "frmColorPicker", MelriZaCommonModule.OperatorName, "WINNAME", "", Nothing, False),
             .DialogLabel = "",
             .RGB = currentColor}
         ' The handler is removed as soon as ShowDialog returns, so only previews made during this
         ' dialog reach the selection.
         AddHandler picker.ColorPickerChanged, AddressOf OnColorPicked
-        picker.ShowDialog(AppAccessors.AppGateway.Forms.frmMDI)
+        picker.ShowDialog(My.Forms.frmMDI)
         RemoveHandler picker.ColorPickerChanged, AddressOf OnColorPicked
         If picker.DialogResult = DialogResult.OK Then
             ApplyColorToSelected(picker.RGB)
@@ -376,11 +373,11 @@ Partial Friend Class DisplayWindow
     End Sub
 
     Public Sub CountUpdatableControls(ByVal index As Short)
-        W7kHE9rWcbWLx9JQ3mTM.GlobalState.FormStates(index).QuantitaOggettiFinestra = 0
-        For Each ctrl As TalvaLor.CtrlWinClass In W7kHE9rWcbWLx9JQ3mTM.GlobalState.ControlCache(index).Values
+        MelriZaCommonModule.FormStates(index).QuantitaOggettiFinestra = 0
+        For Each ctrl As TalvaLor.CtrlWinClass In MelriZaCommonModule.ControlCache(index).Values
             ' The count restarts at zero on each call. CShort throws OverflowException above 32767
             ' updatable controls.
-            If ctrl.CtrlAggiornabile Then W7kHE9rWcbWLx9JQ3mTM.GlobalState.FormStates(index).QuantitaOggettiFinestra = CShort(W7kHE9rWcbWLx9JQ3mTM.GlobalState.FormStates(index).QuantitaOggettiFinestra + 1)
+            If ctrl.CtrlAggiornabile Then MelriZaCommonModule.FormStates(index).QuantitaOggettiFinestra = CShort(MelriZaCommonModule.FormStates(index).QuantitaOggettiFinestra + 1)
         Next
         App.DeviceStatus.CalibrationTools.ResetCalibrationStateIfInactive()
     End Sub
@@ -393,7 +390,7 @@ Partial Friend Class DisplayWindow
 
     Private Sub ReportErrorReason(ByVal ctrl As TalvaLor.CtrlWinClass)
         Dim text As String = ctrl.CustomDescription
-        Dim reason As TalvaLor.DisplayErrorReason = ctrl.NoCommunicationDictionaryID(W7kHE9rWcbWLx9JQ3mTM.GlobalState.IsGridVisible, ApplicationRuntime.PollingModule.IsCalibrationRunning, AppContext.AppContext.CommunicationStatus(0), W7kHE9rWcbWLx9JQ3mTM.GlobalState.FormStates(WindowIndex).Base.Parola_Ok)
+        Dim reason As TalvaLor.DisplayErrorReason = ctrl.NoCommunicationDictionaryID(MelriZaCommonModule.IsGridVisible, ApplicationRuntime.PollingModule.IsCalibrationRunning, AppContext.AppContext.CommunicationStatus(0), MelriZaCommonModule.FormStates(FormIndex).Base.Parola_Ok)
         ' A reason of 0 adds no text. A reason above 0 indexes ErrorReasonTexts and is appended
         ' after a blank line, for example "Pump" + blank line + reason text.
         If reason > 0 Then text = text & Environment.NewLine & Environment.NewLine & AppContext.AppContext.ErrorReasonTexts(reason)
@@ -409,11 +406,11 @@ Partial Friend Class DisplayWindow
         End Get
         Set(ByVal value As Boolean)
             _hasPendingRedraw = value
-            W7kHE9rWcbWLx9JQ3mTM.GlobalState.FormStates(WindowIndex).StatoDatiModificati = value
+            MelriZaCommonModule.FormStates(FormIndex).StatoDatiModificati = value
             ' StatoDatiModificati is updated even while frozen. The "* " title marker changes only
             ' when not frozen and only on a transition, so a change made while frozen shows up in
             ' the title only after the next transition.
-            If Not W7kHE9rWcbWLx9JQ3mTM.GlobalState.FormStates(WindowIndex).Frozen Then
+            If Not MelriZaCommonModule.FormStates(FormIndex).Frozen Then
                 If value Then
                     If _dirtyMarker = "" Then
                         _dirtyMarker = "* "

@@ -5,16 +5,12 @@ Imports EvneZa = CalneZa.EvneZa
 
 
 Namespace VEAXKUri1SumupvQThgK
-Partial Friend Class GlobalWinClass
+Partial Friend Class DisplayController
 
 
-    Private RefreshTimer As System.Windows.Forms.Timer
-    Private PendingWrites As List(Of MelriZa.BookWritingClass)
-    Public WindowIndex As Short
     ''' <summary>
     ''' Editors are found by the key stored in each text box's Tag.
     ''' </summary>
-    Public EditorsByKey As Dictionary(Of String, MelriZa.ValueWriterClass)
 
     Public Sub GetMeasureDatabaseNames(ByRef baseName As String, ByRef basePath As String, ByRef fullName As String, ByRef fullPath As String)
         Dim currentName As String = ""
@@ -22,7 +18,7 @@ Partial Friend Class GlobalWinClass
 
         ' When several controls match, the last one wins. If none match, the ByRef outputs are
         ' left as the caller passed them.
-        For Each ctrl In W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.ControlCache(Me.WindowIndex).Values
+        For Each ctrl In MelriZaCommonModule.ControlCache(Me.FormIndex).Values
             If ctrl.CtrlAggiornabile Then
                 If Trim(ctrl.DbMisCompleto_get()) <> "" Then
                     If System.IO.Path.GetFileNameWithoutExtension(ctrl.DbMisCompleto_get()) <> "" Then
@@ -47,9 +43,9 @@ Partial Friend Class GlobalWinClass
     Public Sub OnSliderKeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
         Dim handled As Boolean = False
         Dim keyCode As Integer = Asc(e.KeyChar)
-        Dim slider As MelriZa.Controllo_SliderDouble2
+        Dim slider As MelriZa.Controllo_SliderDouble
         ' The key press comes from a child control, so the slider is its parent.
-        slider = CType(DirectCast(sender, Control).Parent, MelriZa.Controllo_SliderDouble2)
+        slider = CType(DirectCast(sender, Control).Parent, MelriZa.Controllo_SliderDouble)
 
         HandleKeyPress(slider.ControlKey, keyCode, handled)
         ' Swallows the character so that a handled "+" or "-" is not also typed into the box.
@@ -71,7 +67,7 @@ Partial Friend Class GlobalWinClass
     Public Sub HandleKeyPress(ByVal key As String, ByVal keyCode As Integer, ByRef handled As Boolean)
         ' Unknown keys return early and leave handled as the caller passed it.
         If EditorsByKey.ContainsKey(key) = False Then Exit Sub
-        Dim slider As MelriZa.Controllo_SliderDouble2
+        Dim slider As MelriZa.Controllo_SliderDouble
         Dim textBox As System.Windows.Forms.TextBox
         slider = EditorsByKey.Item(key).EditFreedomSlider
         textBox = EditorsByKey.Item(key).EditFreedomTextBox
@@ -191,7 +187,7 @@ Partial Friend Class GlobalWinClass
 
         ' Live typing is applied only when PrintCopies is 1. A control with custom slider
         ' management decides this through SliderChangeInstantlyApplied instead.
-        Dim applyNow As Boolean = W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.PrintCopies = 1
+        Dim applyNow As Boolean = MelriZaCommonModule.PrintCopies = 1
         If ctrl.CustomSliderManagement Then
             applyNow = ctrl.SliderChangeInstantlyApplied
         End If
@@ -200,7 +196,7 @@ Partial Friend Class GlobalWinClass
         If ConvertInput(ctrl, input, False, value, formatted, hexValue) Then
             If EditorsByKey.ContainsKey(ctrl.MyKeyInCollection) Then
 
-                Dim slider As MelriZa.Controllo_SliderDouble2
+                Dim slider As MelriZa.Controllo_SliderDouble
                 slider = EditorsByKey.Item(ctrl.MyKeyInCollection).EditFreedomSlider
                 If slider IsNot Nothing Then
 
@@ -237,7 +233,7 @@ Partial Friend Class GlobalWinClass
 
         '=========================================================================================
         Dim scaler As GallaNor.ScaleConverter = ctrl.CustomScaling
-        Dim mysize As Integer = ctrl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible)
+        Dim mysize As Integer = ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)
         'statistiche
         Dim mydevindex As Integer = 0 ' statistiche della prima periferica selezionata
         Dim issigned As Boolean = EvneZa.IsSigned(ctrl.CustomConversionANDType)
@@ -253,7 +249,7 @@ Partial Friend Class GlobalWinClass
             ' One binary step in engineering units: range / (2^(bytes*8) - 1). For example, 1 byte
             ' over 0..255 gives 255/255 = 1, and 2 bytes over 0..65535 gives 1. Float type 3 gets
             ' 0, so no tolerance applies to it.
-            risol1 = (maxIng - minIng) / (Math.Pow(2, ctrl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible) * 8) - 1)
+            risol1 = (maxIng - minIng) / (Math.Pow(2, ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) * 8) - 1)
         End If
 
         If EvneZa.IsSigned(ctrl.CustomConversionANDType) Then
@@ -273,7 +269,7 @@ Partial Friend Class GlobalWinClass
                         Dim args(1) As String
                         args(0) = CalneZa.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMinimum_ING_scaled, ctrl.DtbFormat)
                         args(1) = CalneZa.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMaximum_ING_scaled, ctrl.DtbFormat)
-                        ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(70, "#0"), args))
+                        ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(70, "#0"), args))
                     End If
                     Return False
                 End If
@@ -281,8 +277,8 @@ Partial Friend Class GlobalWinClass
 
             ' Converts to binary and back so that the stored value is the one the device will
             ' actually hold, not the typed one.
-            binValue = ctrl.CustomScaling.Ingtobin_X(value, ctrl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible), True)
-            scaledValue = ctrl.CustomScaling.Bintoing_X(binValue, ctrl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible), True)
+            binValue = ctrl.CustomScaling.Ingtobin_X(value, ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), True)
+            scaledValue = ctrl.CustomScaling.Bintoing_X(binValue, ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), True)
 
             ' If rounding through binary flipped the sign, 0x0 is written instead. The real bits
             ' are kept only when the difference is under one step.
@@ -309,7 +305,7 @@ Partial Friend Class GlobalWinClass
                 If showMessages Then
                     Dim args(0) As String
                     args(0) = input
-                    ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(160, "#0"), args))
+                    ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(160, "#0"), args))
                 End If
                 Return False
             End If
@@ -320,7 +316,7 @@ Partial Friend Class GlobalWinClass
                     If showMessages Then
                         Dim args(0) As String
                         args(0) = input
-                        ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(160, "#0"), args))
+                        ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(160, "#0"), args))
                     End If
                     Return False
                 End If
@@ -333,7 +329,7 @@ Partial Friend Class GlobalWinClass
                 If showMessages Then
                     Dim args(0) As String
                     args(0) = input
-                    ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(160, "#0"), args))
+                    ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(160, "#0"), args))
                 End If
                 Return False
             End If
@@ -349,7 +345,7 @@ Partial Friend Class GlobalWinClass
                 If showMessages Then
                     Dim args(0) As String
                     args(0) = input
-                    ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(160, "#0"), args))
+                    ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(160, "#0"), args))
                 End If
                 Return False
             End If
@@ -360,7 +356,7 @@ Partial Friend Class GlobalWinClass
                     If showMessages Then
                         Dim args(0) As String
                         args(0) = input
-                        ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(160, "#0"), args))
+                        ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(160, "#0"), args))
                     End If
                     Return False
                 End If
@@ -371,7 +367,7 @@ Partial Friend Class GlobalWinClass
                 If showMessages Then
                     Dim args(0) As String
                     args(0) = input
-                    ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(160, "#0"), args))
+                    ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(160, "#0"), args))
                 End If
                 Return False
             End If
@@ -380,7 +376,7 @@ Partial Friend Class GlobalWinClass
             ' The bytes are swapped only when the variable has a base name and its device entry is
             ' marked LSBMSB.
             If ctrl.DbMisBasePuro_get <> "" Then
-                If (gLW5RSrSGkRMrniuSOLR.AppContext.o0hrSL7E6iM(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get).LSBMSB) Then
+                If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get).LSBMSB) Then
                     hexDigits = SwapHexBytes(hexDigits)
                 End If
             End If
@@ -401,7 +397,7 @@ Partial Friend Class GlobalWinClass
                 If showMessages Then
                     Dim args(0) As String
                     args(0) = input
-                    ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(160, "#0"), args))
+                    ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(160, "#0"), args))
                 End If
                 Return False
             End If
@@ -410,7 +406,7 @@ Partial Friend Class GlobalWinClass
             Dim hexDigits As String = converted
 
             If ctrl.DbMisBasePuro_get <> "" Then
-                If (gLW5RSrSGkRMrniuSOLR.AppContext.o0hrSL7E6iM(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get).LSBMSB) Then
+                If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get).LSBMSB) Then
                     hexDigits = SwapHexBytes(hexDigits)
                 End If
             End If
@@ -430,11 +426,11 @@ Partial Friend Class GlobalWinClass
             For index = 1 To Len(trimmed)
                 hexDigits = hexDigits & Hex(Asc(Mid(trimmed, index, 1)))
             Next
-            hexLength = ctrl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible) * 2
+            hexLength = ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) * 2
             If Len(hexDigits) < hexLength Then hexDigits = hexDigits.PadRight(hexLength, "0"c)
 
             If ctrl.DbMisBasePuro_get <> "" Then
-                If (gLW5RSrSGkRMrniuSOLR.AppContext.o0hrSL7E6iM(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get).LSBMSB) Then
+                If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get).LSBMSB) Then
                     hexDigits = SwapHexBytes(hexDigits)
                 End If
             End If
@@ -459,7 +455,7 @@ Partial Friend Class GlobalWinClass
 
                         Dim args(0) As String
                         args(0) = input
-                        ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(160, "#0"), args))
+                        ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(160, "#0"), args))
                     End If
                     Return False
                 End If
@@ -472,14 +468,14 @@ Partial Friend Class GlobalWinClass
 
                 value = Val(trimmed)
 
-                Dim myres As ULong = ctrl.CustomScaling.Ingtobin_X(value, ctrl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible), False)
+                Dim myres As ULong = ctrl.CustomScaling.Ingtobin_X(value, ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), False)
                 Dim myoutstr As String = CalneZa.StringModule.HEX_From_Dec(myres)
                 ' An empty hex string from the scaled conversion counts as a failed conversion.
                 If myoutstr = "" Then
                     If showMessages Then
                         Dim args(0) As String
                         args(0) = input
-                        ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(160, "#0"), args))
+                        ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(160, "#0"), args))
                     End If
                     Return False
                 Else
@@ -492,11 +488,11 @@ Partial Friend Class GlobalWinClass
         End If
         ' The hex form may have at most two digits per byte plus the "0x" prefix. A 2-byte
         ' variable allows up to 6 characters, as in "0x1234".
-        If Len(formatted) > (ctrl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible) * 2 + 2) Then
+        If Len(formatted) > (ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) * 2 + 2) Then
             If showMessages Then
                 Dim args(0) As String
                 args(0) = input
-                ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(160, "#0"), args))
+                ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(160, "#0"), args))
             End If
             Return False
         End If
@@ -521,7 +517,7 @@ Partial Friend Class GlobalWinClass
                                 Dim args(1) As String
                                 args(0) = CalneZa.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMinimum_ING_scaled, ctrl.DtbFormat)
                                 args(1) = CalneZa.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMaximum_ING_scaled, ctrl.DtbFormat)
-                                ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(70, "#0"), args))
+                                ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(70, "#0"), args))
                             End If
                             Return False
                         End If
@@ -534,7 +530,7 @@ Partial Friend Class GlobalWinClass
                         ' Decodes the hex back through the scaling, using the database signedness,
                         ' so the limits are checked on what the device would read.
                         Dim myuj2 As ULong = StringModule.ValEsa(formatted)
-                        Dim mytmpdouble As Double = ctrl.CustomScaling.Bintoing_X(myuj2, ctrl.VarAddressAndSize.VarSource.CustomSize(W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.IsGridVisible), IsSigned(ctrl.DtbConversionANDType))
+                        Dim mytmpdouble As Double = ctrl.CustomScaling.Bintoing_X(myuj2, ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), IsSigned(ctrl.DtbConversionANDType))
 
                         If mytmpdouble < ctrl.DtbLimMinimum_ING_scaled Or mytmpdouble > ctrl.DtbLimMaximum_ING_scaled Then
                             ' Within one step outside a limit the value is accepted as decoded,
@@ -548,7 +544,7 @@ Partial Friend Class GlobalWinClass
                                     Dim args(1) As String
                                     args(0) = CalneZa.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMinimum_ING_scaled, ctrl.DtbFormat)
                                     args(1) = CalneZa.StringModule.NUM_to_STRINGA_formato(ctrl.DtbLimMaximum_ING_scaled, ctrl.DtbFormat)
-                                    ClientHelpers.ClientUtilityModule.ShowToast(gLW5RSrSGkRMrniuSOLR.AppContext.m0FrSNhrYS5("MsgBox", "MSG" & Format$(70, "#0"), args))
+                                    ClientHelpers.ClientUtilityModule.ShowToast(AppContext.AppContext.LoadPhrase("MsgBox", "MSG" & Format$(70, "#0"), args))
                                 End If
                                 Return False
                             End If

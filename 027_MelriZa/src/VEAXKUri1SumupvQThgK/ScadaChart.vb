@@ -8,10 +8,8 @@ Imports W7kHE9rWcbWLx9JQ3mTM
 Imports FormHandling
 
 Namespace VEAXKUri1SumupvQThgK
-Partial Friend Class ScadaChart
+Partial Friend Class DisplayController
 
-    Public CurrentWindowIndex As Short
-    Public PendingItems As List(Of SelectionEntry)
 
     Public Function PasteSelectedControls(ByVal incrX As Integer, ByVal incrY As Integer, ByRef CollectionCtrlToSel() As String) As Boolean
         Dim OKCriterio1 As Boolean
@@ -22,7 +20,7 @@ Partial Friend Class ScadaChart
         ' The loop below adds to ControlCache of the current window, so the selection is read from
         ' clones taken first. Enumerating the live dictionaries while adding to one of them would
         ' throw InvalidOperationException.
-        For Each dict As Dictionary(Of Integer, CtrlWinClass) In AppState.ControlCache.Values
+        For Each dict As Dictionary(Of Integer, CtrlWinClass) In MelriZaCommonModule.ControlCache.Values
             For Each ctrlxx As CtrlWinClass In dict.Values
                 colIncollare.Add(DirectCast(ctrlxx.Clone, CtrlWinClass))
             Next
@@ -35,16 +33,16 @@ Partial Friend Class ScadaChart
                 OKCriterio1 = Me.AreLineSettingsCompatible(CtrlCopiato)
                 If OKCriterio1 Then
                     Dim ctrlincollato As CtrlWinClass = DirectCast(CtrlCopiato.Clone, CtrlWinClass)
-                    ctrlincollato.windowindex = Me.CurrentWindowIndex
+                    ctrlincollato.windowindex = Me.FormIndex
                     ctrlincollato.Selected = False
                     ' The copy keeps its offset inside the selection and is shifted by whole grid
                     ' steps. For example, dx_vertice_selezione 40, incrX 3 and GridStepX 8 give
                     ' posx 64.
-                    ctrlincollato.posx = ctrlincollato.dx_vertice_selezione + incrX * AppContext.AppContext.GridStepX
-                    ctrlincollato.posy = ctrlincollato.dy_vertice_selezione + incrY * AppContext.AppContext.GridStepY
-                    ctrlincollato.ID = CalibrationTools.NextControlId(CurrentWindowIndex)
+                    ctrlincollato.posx = ctrlincollato.dx_vertice_selezione + incrX * AppContext.AppContext.GridStep
+                    ctrlincollato.posy = ctrlincollato.dy_vertice_selezione + incrY * AppContext.AppContext.GridStep
+                    ctrlincollato.ID = CalibrationTools.NextControlId(FormIndex)
                     ctrlincollato.OrdineScritturaPerLogStoreEChart = ctrlincollato.ID
-                    ctrlincollato.MyKeyInCollection = CalibrationTools.BuildTimestampedId(CurrentWindowIndex, ctrlincollato.ID)
+                    ctrlincollato.MyKeyInCollection = CalibrationTools.BuildTimestampedId(FormIndex, ctrlincollato.ID)
                     indice += 1
                     ' The first paste replaces the caller's array with a one-element array, and
                     ' each later paste grows it by one. If nothing is pasted, the array is
@@ -59,7 +57,7 @@ Partial Friend Class ScadaChart
                     ctrlincollato.CtrlAggiornabile = True
                     ' Dictionary.Add throws if NextControlId returns an ID already present in this
                     ' window.
-                    AppState.ControlCache(Me.CurrentWindowIndex).Add(ctrlincollato.ID, ctrlincollato)
+                    MelriZaCommonModule.ControlCache(Me.FormIndex).Add(ctrlincollato.ID, ctrlincollato)
                     Me.BuildControl(ctrlincollato)
                     Dim CreatoDeviceDriver As Boolean = False
                     If (ctrlincollato.CtrlAggiornabile) Then
@@ -72,7 +70,7 @@ Partial Friend Class ScadaChart
                                         ' The pointer value comes from the controller of the
                                         ' source window, read with the source control. It is not
                                         ' taken from the new copy.
-                                        ApplyPointerDefault(ctrlincollato, AppState.ItemControllers(CtrlCopiato.windowindex).GetClampedPointerValue(CtrlCopiato))
+                                        ApplyPointerDefault(ctrlincollato, MelriZaCommonModule.ItemControllers(CtrlCopiato.windowindex).GetClampedPointerValue(CtrlCopiato))
                                     End If
                                 End If
                             Case 5
@@ -95,16 +93,16 @@ Partial Friend Class ScadaChart
         Next
         ' Page-wide refreshes run only when at least one control was pasted.
         If PasteSelectedControls Then
-            Me.MarkAllControlsUpdated(CurrentWindowIndex)
-            CalibrationTools.UpdateCommunicationEnabled(CurrentWindowIndex)
-            CalibrationTools.RefreshWindowControls(CurrentWindowIndex)
+            Me.MarkAllControlsUpdated(FormIndex)
+            CalibrationTools.UpdateCommunicationEnabled(FormIndex)
+            CalibrationTools.RefreshWindowControls(FormIndex)
             Me.AlignWindowControls()
             If FormController.ActiveControl IsNot Nothing Then
                 ResetDevices(FormController.ActiveControl.DbMisBasePuro_get(), False)
             End If
             KnobController.HandleKnobLinkState()
             CalibrationTools.RefreshUpdatableState()
-            Modified(True)
+            Modified = True
             If ResolveKind() <> 0 Then
                 RefreshLayout(False, False)
                 RefreshSelection(3, False)
@@ -123,8 +121,8 @@ Partial Friend Class ScadaChart
         Dim DevProtocollo As String = ""
         Dim DevBitRate As Integer = 0
         If CtrlCursor.DbMisBasePuro_get() <> "" Then
-            DevProtocollo = AppContext.AppContext.RtuList(0).ECTCommObj.DevIDVAR(CtrlCursor.DbMisBasePuro_get()).LineString_Application
-            DevBitRate = AppContext.AppContext.RtuList(0).ECTCommObj.DevIDVAR(CtrlCursor.DbMisBasePuro_get()).BitRate_Application
+            DevProtocollo = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CtrlCursor.DbMisBasePuro_get()).LineString_Application
+            DevBitRate = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CtrlCursor.DbMisBasePuro_get()).BitRate_Application
         Else
             SuperDebugPrint("no db")
         End If
@@ -133,7 +131,7 @@ Partial Friend Class ScadaChart
         ' only in RtuList(0).
         If CtrlCursor.DbMisBasePuro_get() <> "" And Not (CtrlCursor.tipo = 1) And DevProtocollo <> "" And DevProtocollo <> "ETHERNET" And DevBitRate <> 0 Then
 
-            For Each CtrlCopiato As CtrlWinClass In AppState.ControlCache(Me.CurrentWindowIndex).Values
+            For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.FormIndex).Values
 
                 If CtrlCopiato.CtrlAggiornabile Then
                     If CtrlCopiato.DbMisBasePuro_get() <> "" Then
@@ -141,10 +139,10 @@ Partial Friend Class ScadaChart
                             ' Existing controls are compared only when their own line string and
                             ' bit rate are set. An existing ETHERNET control is compared like any
                             ' other.
-                            If AppContext.AppContext.RtuList(0).ECTCommObj.DevIDVAR(CtrlCopiato.DbMisBasePuro_get()).LineString_Application <> "" And AppContext.AppContext.RtuList(0).ECTCommObj.DevIDVAR(CtrlCopiato.DbMisBasePuro_get()).BitRate_Application <> 0 Then
+                            If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CtrlCopiato.DbMisBasePuro_get()).LineString_Application <> "" And AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CtrlCopiato.DbMisBasePuro_get()).BitRate_Application <> 0 Then
                                 ' A difference in either line string or bit rate from any one
                                 ' updatable control on the page is enough to refuse.
-                                If DevProtocollo <> AppContext.AppContext.RtuList(0).ECTCommObj.DevIDVAR(CtrlCopiato.DbMisBasePuro_get()).LineString_Application Or Not (DevBitRate = AppContext.AppContext.RtuList(0).ECTCommObj.DevIDVAR(CtrlCopiato.DbMisBasePuro_get()).BitRate_Application) Then
+                                If DevProtocollo <> AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CtrlCopiato.DbMisBasePuro_get()).LineString_Application Or Not (DevBitRate = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CtrlCopiato.DbMisBasePuro_get()).BitRate_Application) Then
                                     AreLineSettingsCompatible = False
                                     Exit For
                                 End If
@@ -159,7 +157,7 @@ Partial Friend Class ScadaChart
     Private Function AllSelectedCompatible() As Boolean
         AllSelectedCompatible = True
 
-        For Each dict As Dictionary(Of Integer, CtrlWinClass) In AppState.ControlCache.Values
+        For Each dict As Dictionary(Of Integer, CtrlWinClass) In MelriZaCommonModule.ControlCache.Values
             For Each CtrlCopiato As CtrlWinClass In dict.Values
 
                 If CtrlCopiato.Selected Then
@@ -180,7 +178,7 @@ Partial Friend Class ScadaChart
         End If
         Dim visibile As Boolean
 
-        For Each CtrlCopiato As CtrlWinClass In AppState.ControlCache(Me.CurrentWindowIndex).Values
+        For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.FormIndex).Values
             If CtrlCopiato.CtrlAggiornabile Then
                 If CtrlCopiato.Selected Then
                     ' Undo is pushed for every selected updatable control. Redo is pushed below
@@ -201,10 +199,10 @@ Partial Friend Class ScadaChart
                 End If
             End If
         Next
-        CalibrationTools.UpdateCommunicationEnabled(CurrentWindowIndex)
+        CalibrationTools.UpdateCommunicationEnabled(FormIndex)
         KnobController.HandleKnobLinkState()
         UpdateStatusItems()
-        Modified(True)
+        Modified = True
         ' Pending items are cleared before the selection is redrawn.
         Me.PendingItems.Clear()
         RefreshSelection(3, False)
@@ -219,7 +217,7 @@ Partial Friend Class ScadaChart
             Exit Sub
         End If
         Dim visibile As Boolean
-        For Each CtrlCopiato As CtrlWinClass In AppState.ControlCache(Me.CurrentWindowIndex).Values
+        For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.FormIndex).Values
             If CtrlCopiato.CtrlAggiornabile Then
                 If CtrlCopiato.Selected Then
                     Me.PushUndoState(CtrlCopiato)
@@ -236,10 +234,10 @@ Partial Friend Class ScadaChart
                 End If
             End If
         Next
-        CalibrationTools.UpdateCommunicationEnabled(CurrentWindowIndex)
+        CalibrationTools.UpdateCommunicationEnabled(FormIndex)
         KnobController.HandleKnobLinkState()
         UpdateStatusItems()
-        Modified(True)
+        Modified = True
         Me.PendingItems.Clear()
         RefreshSelection(3, False)
         If UpdateOutsideControls(True, False) Then
@@ -267,13 +265,13 @@ Partial Friend Class ScadaChart
         Me.TryGetControl(CtrlCursor.MyKeyInCollection, visibile, SwcCopy)
         Dim CreatoDeviceDriver As Boolean
         If visibile Then
-            swidth = SwcCopy.Width * AppContext.AppContext.GridStepX
+            swidth = SwcCopy.Width * AppContext.AppContext.GridStep
             Select Case CtrlCursor.tipo
                 Case 5
                     ' Every selected tipo 5 control takes the cursor's size, whether that size is
                     ' larger or smaller.
                     maxLedOrGaugeOrCustomControlSize = CtrlCursor.LedOrGaugeOrCustomControlSize
-                    For Each CtrlCopiato As CtrlWinClass In AppState.ControlCache(Me.CurrentWindowIndex).Values
+                    For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.FormIndex).Values
                         If CtrlCopiato.Selected Then
                             Select Case CtrlCopiato.tipo
                                 Case 5
@@ -294,7 +292,7 @@ Partial Friend Class ScadaChart
                     Next
                 Case 4
                     maxLedOrGaugeOrCustomControlSize = CtrlCursor.LedOrGaugeOrCustomControlSize
-                    For Each CtrlCopiato As CtrlWinClass In AppState.ControlCache(Me.CurrentWindowIndex).Values
+                    For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.FormIndex).Values
                         If CtrlCopiato.Selected Then
                             Select Case CtrlCopiato.tipo
                                 Case 4
@@ -319,7 +317,7 @@ Partial Friend Class ScadaChart
                     maxlargh1_valenza = CtrlCursor.LarghezzaTesto1
                     maxlargh2_valenza = CtrlCursor.LarghezzaTesto2
                     maxlargh3_valenza = CtrlCursor.LarghezzaTestoV
-                    For Each CtrlCopiato As CtrlWinClass In AppState.ControlCache(Me.CurrentWindowIndex).Values
+                    For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.FormIndex).Values
                         If CtrlCopiato.Selected Then
                             Select Case CtrlCopiato.tipo
                                 ' Tipo 13 counts toward the maxima, but the loop below never
@@ -337,7 +335,7 @@ Partial Friend Class ScadaChart
                             End Select
                         End If
                     Next
-                    For Each CtrlCopiato As CtrlWinClass In AppState.ControlCache(Me.CurrentWindowIndex).Values
+                    For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.FormIndex).Values
                         If CtrlCopiato.Selected Then
                             Select Case CtrlCopiato.tipo
                                 Case 2, 11
@@ -368,11 +366,11 @@ Partial Friend Class ScadaChart
             End Select
         End If
         ' This runs whether or not anything was resized.
-        AppState.FormStates(Me.CurrentWindowIndex).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
-        CalibrationTools.UpdateCommunicationEnabled(CurrentWindowIndex)
+        MelriZaCommonModule.FormStates(Me.FormIndex).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
+        CalibrationTools.UpdateCommunicationEnabled(FormIndex)
         KnobController.HandleKnobLinkState()
         UpdateStatusItems()
-        Modified(True)
+        Modified = True
         Me.PendingItems.Clear()
         RefreshSelection(3, False)
         If UpdateOutsideControls(True, False) Then
@@ -396,7 +394,7 @@ Partial Friend Class ScadaChart
         Dim XMax As Integer = Integer.MinValue
         Dim YMax As Integer = Integer.MinValue
         Dim swcx, swcy As Integer
-        For Each CtrlCopiato As CtrlWinClass In AppState.ControlCache(Me.CurrentWindowIndex).Values
+        For Each CtrlCopiato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.FormIndex).Values
             If CtrlCopiato.Selected Then
                 Dim SwcCopy As New System.Windows.Forms.Control
                 Me.TryGetControl(CtrlCopiato.MyKeyInCollection, visibile, SwcCopy)
@@ -422,7 +420,7 @@ Partial Friend Class ScadaChart
     ''' This is a linear scan of the current window only. The key is compared with the exact string.
     ''' </summary>
     Public Function HasControlWithKey(ByVal MyKeyInCollection As String) As Boolean
-        For Each ctrlxx As CtrlWinClass In AppState.ControlCache(Me.CurrentWindowIndex).Values
+        For Each ctrlxx As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.FormIndex).Values
             If ctrlxx.MyKeyInCollection = MyKeyInCollection Then
                 Return True
             End If
@@ -434,8 +432,8 @@ Partial Friend Class ScadaChart
         ' Unlike the other members, this one tolerates a window with no entry in ControlCache. The
         ' other members index it directly, which throws KeyNotFoundException if the entry is
         ' missing.
-        If AppState.ControlCache.ContainsKey(Me.CurrentWindowIndex) Then
-            For Each ctrl_selezionato As CtrlWinClass In AppState.ControlCache(Me.CurrentWindowIndex).Values
+        If MelriZaCommonModule.ControlCache.ContainsKey(Me.FormIndex) Then
+            For Each ctrl_selezionato As CtrlWinClass In MelriZaCommonModule.ControlCache(Me.FormIndex).Values
                 ' Only the current window is cleared. Selections in other windows stay, and
                 ' PasteSelectedControls reads them.
                 ctrl_selezionato.Selected = False

@@ -2,7 +2,7 @@ Imports B = TalvaLor
 Imports C = CalneZa
 
 Namespace VEAXKUri1SumupvQThgK
-    Partial Friend Class WinEditor
+    Partial Friend Class DisplayController
 
 #Region "VARIABILI"
 
@@ -11,7 +11,6 @@ Namespace VEAXKUri1SumupvQThgK
         ''' Minimum gap in milliseconds between handled keys, compared against
         ''' Environment.TickCount.
         ''' </summary>
-        Private _defaultDelay As Long
         Private _lastKeyTick As Long
         Private _cachedLeft As Integer 'Position_x
         Private _cachedTop As Integer 'Position_y
@@ -21,15 +20,9 @@ Namespace VEAXKUri1SumupvQThgK
         ''' These four fields stand in for the child bounds while ChildForm is Nothing.
         ''' </summary>
         Private _dragStartX2 As Integer 'Left
-        Private _dragStartY As Integer 'Top
         Private _fallbackWidth As Integer 'Width
         Private _fallbackHeight As Integer 'Height
 
-        Public WindowIndex As Short
-        Public ContentPanel As MelriZa.ScreenContent
-        Public ChildForm As Object
-        Private _fallbackScreen As MelriZa.ScreenContent
-        Public PendingItems As List(Of SelectionEntry)
 #End Region
 
 #Region "EVENTI"
@@ -48,7 +41,7 @@ Namespace VEAXKUri1SumupvQThgK
             _lastKeyTick = t
             If t < t1 Then Exit Sub
 
-            If W7kHE9rWcbWLx9JQ3mTM.SharedData.FormStates(WindowIndex).Modifica_Abilitata Then
+            If MelriZaCommonModule.FormStates(FormIndex).Modifica_Abilitata Then
                 ' Ctrl+Z/Y/C run only while editing is enabled. The key still continues into the
                 ' Select below, where it reaches Case Else.
                 If e.KeyCode = Keys.Z AndAlso e.Control Then ReloadAndFocus()
@@ -68,11 +61,11 @@ Namespace VEAXKUri1SumupvQThgK
                     ElseIf HasEnabledWriters() Then
                         DisableOtherEditors(Nothing, Nothing, False)
                     Else
-                        CalibrationData.ActiveWindowProvider.RequestedWindowIndex = WindowIndex
+                        ActiveWindowProvider.RequestedWindowIndex = FormIndex
                     End If
 
                 Case Keys.Delete
-                    If W7kHE9rWcbWLx9JQ3mTM.SharedData.FormStates(WindowIndex).Modifica_Abilitata Then
+                    If MelriZaCommonModule.FormStates(FormIndex).Modifica_Abilitata Then
                         If Not HasEnabledWriters() Then
                             ' Delete requires editing enabled, no open writers, and calibration
                             ' neither locked nor running.
@@ -85,7 +78,7 @@ Namespace VEAXKUri1SumupvQThgK
                 Case Keys.Enter
                     ' Enter acts only when exactly one control is selected.
                     If CountSelected() = 1 Then
-                        For Each ctrl In W7kHE9rWcbWLx9JQ3mTM.SharedData.ControlCache(WindowIndex).Values
+                        For Each ctrl In MelriZaCommonModule.ControlCache(FormIndex).Values
                             If ctrl.Selected Then
                                 ToggleCommand(ctrl)
                                 Exit For
@@ -98,7 +91,7 @@ Namespace VEAXKUri1SumupvQThgK
                         ' Digit keys 1–9 work from both the main row and the numpad. Every enabled
                         ' control whose shortcut index matches is toggled, because the loop does
                         ' not stop at the first match. Indexes outside 1–9 never fire.
-                        For Each ctrl In W7kHE9rWcbWLx9JQ3mTM.SharedData.ControlCache(WindowIndex).Values
+                        For Each ctrl In MelriZaCommonModule.ControlCache(FormIndex).Values
                             If ctrl.CommandEnabled Then
                                 If ctrl.CommandShortCutIndex > 0 Then
                                     Dim ShortCutNum As Integer = CInt(ctrl.CommandShortCutIndex)
@@ -169,17 +162,17 @@ Namespace VEAXKUri1SumupvQThgK
         Private Sub ChildForm_KeyTab()
             C.CommonModuleAC.SuperDebugPrint("ChildForm_KeyTab")
             ' Tab does nothing until the form has fully loaded, and Ctrl+Tab is ignored.
-            If Not W7kHE9rWcbWLx9JQ3mTM.SharedData.FormStates(WindowIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE Then Exit Sub
+            If Not MelriZaCommonModule.FormStates(FormIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE Then Exit Sub
             If My.Computer.Keyboard.CtrlKeyDown Then Exit Sub
             ' Renumbering comes first so the write orders read below are current.
-            App.DeviceStatus.CalibrationTools.RenumberControlsOrder(WindowIndex)
+            App.DeviceStatus.CalibrationTools.RenumberControlsOrder(FormIndex)
 
             Dim xCount As Integer = 0
             Dim CtrlSelezionato As B.CtrlWinClass = Nothing
             Dim OrdineScritturaDiControlloSelezionato As Integer
             ' CtrlSelezionato ends as the last selected control found. Stepping only runs when
             ' exactly one is selected.
-            For Each Ctrl In W7kHE9rWcbWLx9JQ3mTM.SharedData.ControlCache(WindowIndex).Values
+            For Each Ctrl In MelriZaCommonModule.ControlCache(FormIndex).Values
                 If Ctrl.Selected Then
                     CtrlSelezionato = Ctrl
                     xCount = xCount + 1
@@ -200,9 +193,9 @@ Namespace VEAXKUri1SumupvQThgK
                     ' order, so the SortedDictionary yields them in ascending write order. Add
                     ' throws on a repeated write order, and nothing here catches it, so write
                     ' orders must be unique among these controls.
-                    For Each StrumentiLogAbilitatiALog As Integer In W7kHE9rWcbWLx9JQ3mTM.SharedData.ControlCache(WindowIndex).Keys
+                    For Each StrumentiLogAbilitatiALog As Integer In MelriZaCommonModule.ControlCache(FormIndex).Keys
                         Dim CtrlWinClass_TEMP As New B.CtrlWinClass
-                        W7kHE9rWcbWLx9JQ3mTM.SharedData.ControlCache(WindowIndex).TryGetValue(StrumentiLogAbilitatiALog, CtrlWinClass_TEMP)
+                        MelriZaCommonModule.ControlCache(FormIndex).TryGetValue(StrumentiLogAbilitatiALog, CtrlWinClass_TEMP)
                         If CtrlWinClass_TEMP.CtrlAggiornabile Then
                             If CtrlWinClass_TEMP.tipo = 6 Then
                                 Call ListaCtrlAbilitatiALogStore.Add(CtrlWinClass_TEMP.OrdineScritturaPerLogStoreEChart, StrumentiLogAbilitatiALog)
@@ -224,7 +217,7 @@ Namespace VEAXKUri1SumupvQThgK
                                 Try
                                     Dim chiave As Integer
                                     ListaCtrlAbilitatiALogStore.TryGetValue(index, chiave)
-                                    W7kHE9rWcbWLx9JQ3mTM.SharedData.ControlCache(WindowIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
+                                    MelriZaCommonModule.ControlCache(FormIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
                                 Catch ex As Exception
                                     C.CommonModuleAC.SuperDebugPrint(ex.Message)
                                     CtrlSelezionatoDaAbilitare = Nothing
@@ -241,7 +234,7 @@ Namespace VEAXKUri1SumupvQThgK
                                     Try
                                         Dim chiave As Integer
                                         ListaCtrlAbilitatiALogStore.TryGetValue(index, chiave)
-                                        W7kHE9rWcbWLx9JQ3mTM.SharedData.ControlCache(WindowIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
+                                        MelriZaCommonModule.ControlCache(FormIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
                                     Catch ex As Exception
                                         C.CommonModuleAC.SuperDebugPrint(ex.Message)
                                         CtrlSelezionatoDaAbilitare = Nothing
@@ -262,7 +255,7 @@ Namespace VEAXKUri1SumupvQThgK
                                 Try
                                     Dim chiave As Integer
                                     ListaCtrlAbilitatiALogStore.TryGetValue(index, chiave)
-                                    W7kHE9rWcbWLx9JQ3mTM.SharedData.ControlCache(WindowIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
+                                    MelriZaCommonModule.ControlCache(FormIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
                                 Catch ex As Exception
                                     C.CommonModuleAC.SuperDebugPrint(ex.Message)
                                     CtrlSelezionatoDaAbilitare = Nothing
@@ -280,7 +273,7 @@ Namespace VEAXKUri1SumupvQThgK
                                     Try
                                         Dim chiave As Integer
                                         ListaCtrlAbilitatiALogStore.TryGetValue(index, chiave)
-                                        W7kHE9rWcbWLx9JQ3mTM.SharedData.ControlCache(WindowIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
+                                        MelriZaCommonModule.ControlCache(FormIndex).TryGetValue(chiave, CtrlSelezionatoDaAbilitare)
                                     Catch ex As Exception
                                         C.CommonModuleAC.SuperDebugPrint(ex.Message)
                                         CtrlSelezionatoDaAbilitare = Nothing
@@ -294,7 +287,7 @@ Namespace VEAXKUri1SumupvQThgK
                     ' fails, the new selection stays and the error is only logged. PendingItems is
                     ' cleared before RefreshSelection so the refresh does not see the previous
                     ' selection.
-                    If CtrlSelezionatoDaAbilitare IsNot Nothing AndAlso CtrlSelezionatoDaAbilitare.windowindex = WindowIndex AndAlso CtrlSelezionatoDaAbilitare.tipo = 6 Then
+                    If CtrlSelezionatoDaAbilitare IsNot Nothing AndAlso CtrlSelezionatoDaAbilitare.windowindex = FormIndex AndAlso CtrlSelezionatoDaAbilitare.tipo = 6 Then
                         CtrlSelezionato.Selected = False
                         CtrlSelezionatoDaAbilitare.Selected = True
                         PendingItems.Clear()
@@ -323,8 +316,8 @@ Namespace VEAXKUri1SumupvQThgK
             If App.DeviceStatus.CalibrationTools.IsLocked = True Then
                 ' Nothing happens if this form is already in calibration communication submode.
                 ' Otherwise, while calibration is locked, this window is activated.
-                If W7kHE9rWcbWLx9JQ3mTM.SharedData.FormStates(WindowIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then Exit Sub
-                App.DeviceStatus.CalibrationTools.ActivateWindowByIndex(WindowIndex)
+                If MelriZaCommonModule.FormStates(FormIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then Exit Sub
+                App.DeviceStatus.CalibrationTools.ActivateWindowByIndex(FormIndex)
             End If
         End Sub
 
@@ -332,7 +325,7 @@ Namespace VEAXKUri1SumupvQThgK
             If ChildForm IsNot Nothing Then
                 ' Bounds are logged only for the native style, because LogChildFormBounds casts to
                 ' ChildForm_NATIVE.
-                If CalibrationData.ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     LogChildFormBounds()
                 End If
             End If
@@ -343,7 +336,7 @@ Namespace VEAXKUri1SumupvQThgK
             ' Same as OnHostResized, but only between OnActivated and OnDeactivated.
             If _isActive = True Then
                 If ChildForm IsNot Nothing Then
-                    If CalibrationData.ActiveWindowProvider.UseMetroStyle = False Then
+                    If ActiveWindowProvider.IsMetroStyle = False Then
                         LogChildFormBounds()
                     End If
                 End If
@@ -352,7 +345,7 @@ Namespace VEAXKUri1SumupvQThgK
         End Sub
 
         Public Sub LogChildFormBounds()
-            If Not W7kHE9rWcbWLx9JQ3mTM.SharedData.FormStates(WindowIndex).RealChild Then
+            If Not MelriZaCommonModule.FormStates(FormIndex).RealChild Then
                 AppContext.AppContext.DisplayWindowsCoord()
             Else
                 ' Logs corners and size. Left 10, Top 20, Width 300, Height 200 gives x1 10, y1
@@ -391,18 +384,18 @@ Namespace VEAXKUri1SumupvQThgK
 
             ' If the child position and the panel size are unchanged, this exits early, and the
             ' export workspace is not rebuilt.
-            If _cachedLeft = W7kHE9rWcbWLx9JQ3mTM.SharedData.ItemControllers(WindowIndex).GetChildLeft() And _cachedTop = W7kHE9rWcbWLx9JQ3mTM.SharedData.ItemControllers(WindowIndex).GetChildTop() And _cachedWidth = ContentPanel.Width And _cachedHeight = ContentPanel.Height Then
+            If _cachedLeft = MelriZaCommonModule.ItemControllers(FormIndex).GetChildLeft() And _cachedTop = MelriZaCommonModule.ItemControllers(FormIndex).GetChildTop() And _cachedWidth = ContentPanel.Width And _cachedHeight = ContentPanel.Height Then
                 Exit Sub
             End If
-            _cachedLeft = W7kHE9rWcbWLx9JQ3mTM.SharedData.ItemControllers(WindowIndex).GetChildLeft()
-            _cachedTop = W7kHE9rWcbWLx9JQ3mTM.SharedData.ItemControllers(WindowIndex).GetChildTop()
+            _cachedLeft = MelriZaCommonModule.ItemControllers(FormIndex).GetChildLeft()
+            _cachedTop = MelriZaCommonModule.ItemControllers(FormIndex).GetChildTop()
 
             ' Position-only changes skip the layout refresh. A size change refreshes only a
             ' visible host: the native child, the metro child, or the fallback screen when there
             ' is no child.
             If _cachedWidth <> ContentPanel.Width Or _cachedHeight <> ContentPanel.Height Then
                 If ChildForm IsNot Nothing Then
-                    If CalibrationData.ActiveWindowProvider.UseMetroStyle = False Then
+                    If ActiveWindowProvider.IsMetroStyle = False Then
                         If CType(ChildForm, MelriZa.ChildForm_NATIVE).Visible Then
                             RefreshLayoutForMode(True)
                         End If
@@ -450,7 +443,7 @@ Namespace VEAXKUri1SumupvQThgK
         ''' </summary>
         Public Function GetChildTop() As Integer
             If ChildForm IsNot Nothing Then
-                If CalibrationData.ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     Return CType(ChildForm, MelriZa.ChildForm_NATIVE).Top
                 Else
                     Return CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Top
@@ -462,7 +455,7 @@ Namespace VEAXKUri1SumupvQThgK
 
         Public Sub SetChildTop(ByVal value As Integer)
             If ChildForm IsNot Nothing Then
-                If CalibrationData.ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     CType(ChildForm, MelriZa.ChildForm_NATIVE).Top = value
                 Else
                     CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Top = value
@@ -476,7 +469,7 @@ Namespace VEAXKUri1SumupvQThgK
 
         Public Function GetChildBottom() As Integer
             If ChildForm IsNot Nothing Then
-                If CalibrationData.ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     Return CType(ChildForm, MelriZa.ChildForm_NATIVE).Bottom
                 Else
                     Return CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Bottom
@@ -489,7 +482,7 @@ Namespace VEAXKUri1SumupvQThgK
 
         Public Function GetChildLeft() As Integer
             If ChildForm IsNot Nothing Then
-                If CalibrationData.ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     Return CType(ChildForm, MelriZa.ChildForm_NATIVE).Left
                 Else
                     Return CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Left
@@ -501,7 +494,7 @@ Namespace VEAXKUri1SumupvQThgK
 
         Public Sub SetChildLeft(ByVal value As Integer)
             If ChildForm IsNot Nothing Then
-                If CalibrationData.ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     CType(ChildForm, MelriZa.ChildForm_NATIVE).Left = value
                 Else
                     CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Left = value
@@ -513,7 +506,7 @@ Namespace VEAXKUri1SumupvQThgK
 
         Public Function GetChildRight() As Integer
             If ChildForm IsNot Nothing Then
-                If CalibrationData.ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     Return CType(ChildForm, MelriZa.ChildForm_NATIVE).Right
                 Else
                     Return CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Right
@@ -525,7 +518,7 @@ Namespace VEAXKUri1SumupvQThgK
         End Function
         Public Function GetChildWidth() As Integer
             If ChildForm IsNot Nothing Then
-                If CalibrationData.ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     Return CType(ChildForm, MelriZa.ChildForm_NATIVE).Width
                 Else
                     Return CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Width
@@ -537,7 +530,7 @@ Namespace VEAXKUri1SumupvQThgK
 
         Public Sub SetChildWidth(ByVal value As Integer)
             If ChildForm IsNot Nothing Then
-                If CalibrationData.ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     CType(ChildForm, MelriZa.ChildForm_NATIVE).Width = value
                 Else
                     CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Width = value
@@ -549,7 +542,7 @@ Namespace VEAXKUri1SumupvQThgK
 
         Public Function GetChildHeight() As Integer
             If ChildForm IsNot Nothing Then
-                If CalibrationData.ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     Return CType(ChildForm, MelriZa.ChildForm_NATIVE).Height
                 Else
                     Return CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Height
@@ -561,7 +554,7 @@ Namespace VEAXKUri1SumupvQThgK
 
         Public Sub SetChildHeight(ByVal value As Integer)
             If ChildForm IsNot Nothing Then
-                If CalibrationData.ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     CType(ChildForm, MelriZa.ChildForm_NATIVE).Height = value
                 Else
                     CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Height = value
@@ -573,7 +566,7 @@ Namespace VEAXKUri1SumupvQThgK
 
         Public Sub RefreshChild()
             If ChildForm IsNot Nothing Then
-                If CalibrationData.ActiveWindowProvider.UseMetroStyle = False Then
+                If ActiveWindowProvider.IsMetroStyle = False Then
                     CType(ChildForm, MelriZa.ChildForm_NATIVE).Refresh()
                 Else
                     CType(CType(ChildForm, MelriZa.ChildForm_METRO), Control).Refresh()

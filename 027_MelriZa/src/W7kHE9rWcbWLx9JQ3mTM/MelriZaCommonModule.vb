@@ -112,7 +112,6 @@ Partial Friend Module MelriZaCommonModule
     Public RetryLimit As Integer
 
     Public RecentFiles As New List(Of String)
-    Public StateInfo As DisplayStateInfo
     ''' <summary>
     ''' Declared without New, unlike RecentFiles, so it is Nothing until assigned.
     ''' </summary>
@@ -366,6 +365,112 @@ Partial Friend Module MelriZaCommonModule
         Public ShowHeader As Boolean
         Public ShowFooter As Boolean
 
+        ''' <summary>What the channel picker (frmDeviceChannel) is asked for and what it chose: the device, the channel or calibration, the new device's description.</summary>
+        Public BaseDb As String
+        Public CalibrationDescriptor As String
+        Public CalibrationName As String
+        Public ChFormChannel As String
+        Public ChFormDevice As String
+        Public ChannelDescription As String
+        Public ChannelName As String
+        Public ChannelUnit As String
+        Public ControlloTipoPAeD As String
+        Public Descriptor As String
+        Public DevName As String
+        Public DeviceBaseKey As String
+        Public DeviceBaseName As String
+        Public DeviceCompleteName As String
+        Public DeviceFilePath As String
+        Public DeviceFilter As String
+        Public DeviceGroupName As String
+        Public DeviceName As String
+        Public DeviceShortName As String
+        Public IDTableName As String
+        Public IOname As String
+        Public InternalDescriptorENIDAndSuchlike As String
+        Public MainFileDevice As String
+        Public NewDevice_BaseDescription As String
+        Public NewDevice_Descriptor As String
+        Public NewDevice_Descriptor_TabellaImmagine As String
+        Public NewDevice_DeviceFilter As String
+        Public NewDevice_ListName As String
+        Public NewDevice_SelectedDevice As String
+        Public NewDevice_hTabelle As String
+        Public NewName As String
+        Public NewObjType As String
+        Public PendingPath As String
+        Public ProvenienzaDbDevice As String
+        Public SearchText As String
+        Public SelectedAttributeName As String
+        Public SelectedDescriptor As String
+        Public SelectedDevice As String
+        Public SelectedDeviceName As String
+        Public SelectedObjectType As String
+        Public SourceText As String
+        Public StructuredVariable As String
+        Public StructuredVariableDescription As String
+        Public TableLabel As String
+        Public TableName As String
+        Public UnknowPath As String
+        Public UserDefinedDevice As String
+        Public forzaCanaleControlloCheck As String
+        Public forzaCanaleNomeControllo As String
+        Public GroupCode As String
+        Public CalibrationCategory As Integer
+        Public CalibrationCount As Integer
+        Public CalibrationIndex As Integer
+        Public CalibrationTableIndex As Integer
+        Public ChannelIndex As Integer
+        Public DescriptorCategory As Integer
+        Public DeviceEfiId As Integer
+        Public EfiId As Integer
+        Public NewCategory As Integer
+        Public NewDevice_NextIndex_0BasedForMultipleSameNameCalibration As Integer
+        Public NewDevice_RestCategory As Integer
+        Public NewDevice_RestFilter As Integer
+        Public NewDevice_iIndex_0_Based As Integer
+        Public NewNumber As Integer
+        Public OSTVersion As Integer
+        Public ResultCode As Integer
+        Public SelectedIndex As Integer
+        Public SelectedObjectId As Integer
+        Public SelectedObjectIndex As Integer
+        Public SourceCount As Integer
+        Public forzaCanaleDatiIncolonnatiAlias As Integer
+        Public forzaTipoControlloCheck As Integer
+        Public GroupCount As Integer
+        Public EDIID As Byte
+        Public AddressType As Boolean
+        Public AddressableDescriptorProperty As Boolean
+        Public CalibrationMode As Boolean
+        Public ChannelSelection As Boolean
+        Public ControlloAliasG As Boolean
+        Public ControlloPuntaStatico As Boolean
+        Public DbMultiDevice As Boolean
+        Public ElfOriented As Boolean
+        Public IsAnalogic As Boolean
+        Public IsNewChannel As Boolean
+        Public IsReadOnly As Boolean
+        Public IsSpecialControl As Boolean
+        Public ItCanAddressDescriptorAttribute As Boolean
+        Public KeepVariableColumnValues As Boolean
+        Public LocalLanguageActive As Boolean
+        Public MultiDimensional As Boolean
+        Public NewDevice_Abort As Boolean
+        Public NewDevice_MainDevice As Boolean
+        Public NewDevice_NeedToBePrepared As Boolean
+        Public OddTypesOnly As Boolean
+        Public OutOfDisplay As Boolean
+        Public SelectionEnabled As Boolean
+        Public SettedViaProgram As Boolean
+        Public ShowCalibrations As Boolean
+        Public ShowDevices As Boolean
+        Public SingleSelection As Boolean
+        Public TipoControlloDatiIncolonnati2_Checked As Boolean
+        Public WritableOnly As Boolean
+        Public cTipoControlloDAlias As Boolean
+        Public controllaSoloCanaliImportazione As Boolean
+
     End Structure
 
     Public Structure ColumnSetting
@@ -392,6 +497,67 @@ Partial Friend Module MelriZaCommonModule
         Linea
 
     End Enum
+
+    Public CFG_AUTORESTORE As Boolean
+    Public ContinuousPolling As Boolean
+    Public DatabaseInUse As Boolean
+    Public IsClosing As Boolean
+    Public MaximizePending As Boolean
+    Public ReloadAllRequested As Boolean
+    Public DefaultFontValue As Font
+    Public DisplayFont As Font
+    Public FontControlliVirtuali As Font
+    Public Fonte_Testo_Title As Font
+    Public MarkerColor As Color
+    Public DisplayPreviewEnable As Integer
+    Public DisplayPreviewImageMaxSize As Integer
+    Public LastConnectionCheckTicks As Integer
+    Public StripChartStartTick As Integer
+    Public kCeraFEvBTv As Integer
+    Public nomeapparato() As String = New String() {}
+    Public FixedAreaContainer As UserControlTabContainer
+    Public FixedPageContainer As UserControlTabContainer
+
+    ''' <summary>
+    ''' One byte to read from a device: FileChecksum holds the last address of its block.
+    ''' </summary>
+    Public Structure ReadRangeEntry
+        Public FileName As String
+        Public StartAddress As UInt32
+        Public FileChecksum As UInt32
+    End Structure
+
+    Public ReadRanges(1000) As ReadRangeEntry
+
+    ''' <summary>New controls of the editor: aligned to the device base (1), their font and title colours.</summary>
+    Public CacheAligBaseTo As Integer
+    Public FontDefaultNew As Font = SystemFonts.DefaultFont
+    Public BaseFont As Font = SystemFonts.DefaultFont
+    Public FontForeColor As Integer
+    Public FontBackColor As Integer
+
+    ''' <summary>The settings of the options dialog (frmSetCom), kept in the device-database server's general settings; the flags are 0 or 1.</summary>
+    Public ComPort As Integer
+    Public BaudRate As Integer
+    Public AsapComPort As Integer
+    Public AsapBaudRate As Integer
+    Public SerialPortsEnable As Boolean
+    Public SerialPortsAvailable(255) As Boolean
+    Public SliderValueMaxChangeStep As Integer
+    Public PotSideGridColumns As Integer
+    Public EditorShowAllBP As Integer
+    Public EditorDynamicEditPoint As Integer
+    Public LearnEnabled As Integer
+    Public DockedTabsEnabled As Integer
+    Public DisablePotAfterStore As Integer
+    Public ConfirmChangesOnline As Integer
+    Public ConfirmChangesOffline As Integer
+    Public ValueSliderEnabled As Integer
+    Public ImmediateValueChanges As Integer
+    Public QuickPropertyAccessEnabled As Integer
+    Public DefaultDatabaseSynchronizationMode As Integer
+    Public AuxiliaryFlag As Integer
+    Public ShutdownRequested As Boolean
 
 End Module
 End Namespace

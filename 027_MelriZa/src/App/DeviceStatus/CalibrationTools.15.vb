@@ -83,8 +83,8 @@ Partial Module CalibrationTools
         If (AppContext.AppContext.LJurShG1IXs) Then
 
             Dim sharedData As EvmeLor = AppContext.AppContext.DeviceCatalog
-            Dim remoteInterface As IRemoteDeviceManagementInterface = AppContext.AppContext.NoIrxUlxllk
-            Dim alterDevice As DorroLio.EvmeLor.AlterDeviceEnum = AppContext.AppContext.oOurSFLjMId
+            Dim remoteInterface As IRemoteDeviceManagementInterface = AppContext.AppContext.RemoteDeviceManager
+            Dim alterDevice As DorroLio.EvmeLor.AlterDeviceEnum = AppContext.AppContext.AlterDeviceMode
             Dim deviceName As String = ClientHelpers.ClientUtilityModule.LastDeviceName
 
             ' The state is saved as the text "1" or "0".
@@ -258,7 +258,7 @@ Partial Module CalibrationTools
     Public Function FindControlByKey(ByVal key As String, Optional ByRef found As Boolean = False) As CtrlWinClass
         found = False
         ' The first match across all groups is returned.
-        For Each windowGroup As Dictionary(Of Integer, CtrlWinClass) In W7kHE9rWcbWLx9JQ3mTM.AdRXgerWoo3VOqwfiRPt.ControlCache.Values
+        For Each windowGroup As Dictionary(Of Integer, CtrlWinClass) In MelriZaCommonModule.ControlCache.Values
             For Each ctrlWin As CtrlWinClass In windowGroup.Values
                 If ctrlWin.MyKeyInCollection = key Then
                     found = True

@@ -114,12 +114,12 @@ Partial Module CalibrationTools
             If ChildForms Is Nothing Then
                 ' The three arrays are grown together so one index addresses a window in each.
                 ' Preserve keeps windows already created, and the arrays are never shrunk.
-                ReDim Preserve ECTScreenContents(indice)
+                ReDim Preserve ScreenContents(indice)
                 ReDim Preserve ChildForms(indice)
                 ReDim Preserve ItemControllers(indice)
             Else
                 If indice >= ChildForms.Length Then
-                    ReDim Preserve ECTScreenContents(indice)
+                    ReDim Preserve ScreenContents(indice)
                     ReDim Preserve ChildForms(indice)
                     ReDim Preserve ItemControllers(indice)
                 End If
@@ -130,7 +130,7 @@ Partial Module CalibrationTools
             ' and a docked tab is built only when the whole test is false.
             If LastErrorCode = 0 And barradima <> "" Or Not visibleParent Then
 
-                If Not ActiveWindowProvider.RibbonOn411 Then
+                If Not ActiveWindowProvider.IsMetroStyle Then
                     ChildForms(indice) = New ChildForm_NATIVE(indice)
                     CType(ChildForms(indice), ChildForm_NATIVE).MaximizeBox = maxBoxAttivato
                     CType(ChildForms(indice), ChildForm_NATIVE).Visible = False
@@ -175,16 +175,16 @@ Partial Module CalibrationTools
                 ' For parentless windows, the tab title passed in is replaced by the one
                 ' EnsureHiddenTab returns.
                 If Not visibleParent Then barradima = MainWindowModule.EnsureHiddenTab()
-                ItemControllers(indice).TitoloTabProcessPage = barradima
+                ItemControllers(indice).PageKey = barradima
             Else
-                ECTScreenContents(indice) = New ScreenContent(indice) With {.Visible = False, .Text = NormalizeDevicePath(testoformattivo)}
-                Dim nuovaFinestra As New FinestraObj(ECTScreenContents(indice), ECTScreenContents(indice), indice)
+                ScreenContents(indice) = New ScreenContent(indice) With {.Visible = False, .Text = NormalizeDevicePath(testoformattivo)}
+                Dim nuovaFinestra As New FinestraObj(ScreenContents(indice), ScreenContents(indice), indice)
                 nuovaFinestra.SetChildLeft(x)
                 nuovaFinestra.SetChildTop(y)
                 nuovaFinestra.SetChildWidth(lungh)
                 nuovaFinestra.SetChildHeight(altezz)
                 nuovaFinestra.WindowIcon = icona
-                nuovaFinestra.TitoloTabProcessPage = barradima
+                nuovaFinestra.PageKey = barradima
                 ' A fresh GUID gives each docked window a title no other window shares.
                 nuovaFinestra.Title = CType(System.Guid.NewGuid.ToString, Char())
                 ItemControllers(indice) = nuovaFinestra
@@ -212,7 +212,7 @@ Partial Module CalibrationTools
 
                 Dim itemContainer1 As New DevComponents.DotNetBar.DockContainerItem()
                 itemContainer1.Text = NormalizeDevicePath(testoformattivo)
-                itemContainer1.Control = ECTScreenContents(indice)
+                itemContainer1.Control = ScreenContents(indice)
                 presenceindex = mybar.Items.Add(itemContainer1)
 
                 ' A hidden bar is shown and laid out again so the new tab becomes visible.

@@ -111,14 +111,14 @@ Partial Module CalibrationTools
         '
         ' Chiude lo stato della finestra attiva
         '
-        If CalibrationData.ActiveWindowProvider.CurrentWindow IsNot Nothing Then
-            CalibrationData.ActiveWindowProvider.SaveCurrentWindow()
-            CalibrationData.ActiveWindowProvider.SetCurrentWindowEnabled(False)
+        If ActiveWindowProvider.CurrentWindow IsNot Nothing Then
+            ActiveWindowProvider.SaveCurrentWindow()
+            ActiveWindowProvider.SetCurrentWindowEnabled(False)
         End If
 
         ' Exits with -1 before the cursor and global flags are changed, so nothing needs
         ' restoring.
-        If Not CalibrationData.ActiveWindowProvider.CanOpenWindow Then Exit Function
+        If Not ActiveWindowProvider.CanOpenWindow Then Exit Function
 
         ' From here on the path is upper case. The loaded check, DatabaseName and SetDatabasePath
         ' all see the same form, so paths differing only in case are treated alike.
@@ -128,7 +128,7 @@ Partial Module CalibrationTools
         ' Controlla gia' se win e' aperta
         '
         If IsDatabaseFileLoaded(fullPath) Then
-            CalibrationData.ActiveWindowProvider.ActivateWindow(filenome)
+            ActiveWindowProvider.ActivateWindow(filenome)
             Exit Function
         End If
 
@@ -324,7 +324,7 @@ Partial Module CalibrationTools
                     ' A device marked Unsupported in the catalog shows message 147 and the open is
                     ' aborted.
                     If CType(AppContext.AppContext.DeviceCatalog.DevicesDataSet.Tables("Devices").Rows(index_dev).Item("Unsupported"), Boolean) Then
-                        DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainResourceManager, AppContext.AppContext.CurrentCulture, AppContext.AppContext.ResourceSchedaPrincipale, OperatorName, MsgBoxStyle.OkOnly, 147, {DeviceName})
+                        DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 147, {DeviceName})
                         '
                         ' dispositivo non supportato: si esce
                         '
@@ -335,7 +335,7 @@ Partial Module CalibrationTools
                 Else
                     ' The device is not in the catalog. The user may pick another one; answering
                     ' No aborts the open.
-                    prova = DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainResourceManager, AppContext.AppContext.CurrentCulture, AppContext.AppContext.ResourceSchedaPrincipale, OperatorName, MsgBoxStyle.YesNo, 18, {DeviceName})
+                    prova = DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.YesNo, 18, {DeviceName})
 
                     If prova = MsgBoxResult.Yes Then
 
@@ -394,7 +394,7 @@ Partial Module CalibrationTools
                             ' The multi-device suffix is stripped before checking the file. The
                             ' loop repeats the picker until the chosen device's file exists.
                             If File.Exists(AppContext.AppContext.DeviceCatalog.CleanMultiDeviceSuffix(Win_Device_Location_try)) = False Then
-                                DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainResourceManager, AppContext.AppContext.CurrentCulture, AppContext.AppContext.ResourceSchedaPrincipale, OperatorName, MsgBoxStyle.OkOnly, 14, {})
+                                DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 14, {})
                             End If
                         Loop Until (File.Exists(AppContext.AppContext.DeviceCatalog.CleanMultiDeviceSuffix(Win_Device_Location_try)))
                     Else
@@ -789,10 +789,10 @@ Partial Module CalibrationTools
             ' Titolo della finestra
             '
 
-            topwin = CInt(MyWinIniDTS.Tables("Main").Rows(0)("Top")) * AppContext.AppContext.DpiScaleY
-            leftwin = CInt(MyWinIniDTS.Tables("Main").Rows(0)("Left")) * AppContext.AppContext.DpiScaleX
-            widthWin = CInt(MyWinIniDTS.Tables("Main").Rows(0)("Width")) * AppContext.AppContext.DpiScaleX
-            heigthwin = CInt(MyWinIniDTS.Tables("Main").Rows(0)("Height")) * AppContext.AppContext.DpiScaleY
+            topwin = CInt(MyWinIniDTS.Tables("Main").Rows(0)("Top")) * AppContext.AppContext.ScaleY
+            leftwin = CInt(MyWinIniDTS.Tables("Main").Rows(0)("Left")) * AppContext.AppContext.ScaleX
+            widthWin = CInt(MyWinIniDTS.Tables("Main").Rows(0)("Width")) * AppContext.AppContext.ScaleX
+            heigthwin = CInt(MyWinIniDTS.Tables("Main").Rows(0)("Height")) * AppContext.AppContext.ScaleY
 
             '
             ' Gestione livello smoothing
@@ -962,10 +962,10 @@ Partial Module CalibrationTools
         ' If the window cannot be created, the post-creation initialisation is skipped but loading
         ' continues.
         If CreateWindowForm(newFormIndex,
-                            CInt(leftwin / AppContext.AppContext.DpiScaleX),
-                            CInt(topwin / AppContext.AppContext.DpiScaleY),
-                            CInt(widthWin / AppContext.AppContext.DpiScaleX),
-                            CInt(heigthwin / AppContext.AppContext.DpiScaleY),
+                            CInt(leftwin / AppContext.AppContext.ScaleX),
+                            CInt(topwin / AppContext.AppContext.ScaleY),
+                            CInt(widthWin / AppContext.AppContext.ScaleX),
+                            CInt(heigthwin / AppContext.AppContext.ScaleY),
                             myicon,
                             callerform,
                             uniqueid,
@@ -990,13 +990,13 @@ Partial Module CalibrationTools
                 Dim fulltext As String = String.Join(vbCrLf, differences.ToArray())
                 Select Case listaoggetti
                     Case "CalibrationValues"
-                        DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainResourceManager, AppContext.AppContext.CurrentCulture, AppContext.AppContext.ResourceSchedaPrincipale, OperatorName, MsgBoxStyle.OkOnly, 51, {fulltext})
+                        DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 51, {fulltext})
                     Case "CalibrationCurves"
-                        DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainResourceManager, AppContext.AppContext.CurrentCulture, AppContext.AppContext.ResourceSchedaPrincipale, OperatorName, MsgBoxStyle.OkOnly, 52, {fulltext})
+                        DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 52, {fulltext})
                     Case "CalibrationMaps"
-                        DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainResourceManager, AppContext.AppContext.CurrentCulture, AppContext.AppContext.ResourceSchedaPrincipale, OperatorName, MsgBoxStyle.OkOnly, 53, {fulltext})
+                        DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 53, {fulltext})
                     Case Else
-                        DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainResourceManager, AppContext.AppContext.CurrentCulture, AppContext.AppContext.ResourceSchedaPrincipale, OperatorName, MsgBoxStyle.OkOnly, 54, {fulltext})
+                        DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 54, {fulltext})
                 End Select
                 ' Every cached item is marked selected so that DeleteSelectedItems removes all of
                 ' them before FileClose.
@@ -1018,7 +1018,7 @@ Partial Module CalibrationTools
             Else
                 If differences.Count > 0 Then
                     Dim fulltext As String = String.Join(vbCrLf, differences.ToArray())
-                    DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainResourceManager, AppContext.AppContext.CurrentCulture, AppContext.AppContext.ResourceSchedaPrincipale, OperatorName, MsgBoxStyle.OkOnly, 51, {fulltext})
+                    DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 51, {fulltext})
                 End If
             End If
 
@@ -1043,20 +1043,20 @@ Partial Module CalibrationTools
         If ControlCache.ContainsKey(newFormIndex) Then
             For Each loadedCtrl In ControlCache(newFormIndex).Values
                 Dim addFailed As Boolean = False
-                ItemControllers(newFormIndex).AddControlToWindow(True, loadedCtrl, -1, addFailed, True, True)
+                ItemControllers(newFormIndex).CreateDeviceDriver(True, loadedCtrl, -1, addFailed, True, True)
                 Dim nowTick As Long
                 ' A failed add aborts the open the same way as a failed duplicate check: all items
                 ' are deleted and the window closed.
                 If addFailed Then
                     Select Case listaoggetti
                         Case "CalibrationValues"
-                            DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainResourceManager, AppContext.AppContext.CurrentCulture, AppContext.AppContext.ResourceSchedaPrincipale, OperatorName, MsgBoxStyle.OkOnly, 51, {""})
+                            DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 51, {""})
                         Case "CalibrationCurves"
-                            DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainResourceManager, AppContext.AppContext.CurrentCulture, AppContext.AppContext.ResourceSchedaPrincipale, OperatorName, MsgBoxStyle.OkOnly, 52, {""})
+                            DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 52, {""})
                         Case "CalibrationMaps"
-                            DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainResourceManager, AppContext.AppContext.CurrentCulture, AppContext.AppContext.ResourceSchedaPrincipale, OperatorName, MsgBoxStyle.OkOnly, 53, {""})
+                            DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 53, {""})
                         Case Else
-                            DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainResourceManager, AppContext.AppContext.CurrentCulture, AppContext.AppContext.ResourceSchedaPrincipale, OperatorName, MsgBoxStyle.OkOnly, 54, {""})
+                            DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 54, {""})
                     End Select
                     If ControlCache.ContainsKey(newFormIndex) Then
                         For Each tmpctrlwin As TalvaLor.CtrlWinClass In ControlCache(newFormIndex).Values
