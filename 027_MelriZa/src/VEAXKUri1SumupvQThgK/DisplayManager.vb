@@ -71,14 +71,14 @@ Partial Friend Class DisplayController
                     AddHandler .MySideGrid.DoubleClick, AddressOf Me.ForwardGridClick
                     AddHandler .MyCursorLayout.DoubleClick, AddressOf Me.OnCursorLayoutDoubleClick
                     AddHandler .MyPotTitle.DoubleClick, AddressOf Me.ForwardLabelClick
-                    AddHandler .MyValueBox.DoubleClick, AddressOf Me.ForwardTextBoxClick
+                    AddHandler .MyPotValue.DoubleClick, AddressOf Me.ForwardTextBoxClick
                     AddHandler .MyCursor.DoubleClick, AddressOf Me.ForwardGaugeClick
                     AddHandler .MouseDown, AddressOf Me.HandlePotentiometerMouseDown
                     AddHandler .MyLayout.MouseDown, AddressOf Me.OnPotLayoutMouseDown
                     AddHandler .MySideGrid.MouseDown, AddressOf Me.ForwardGridMouseDown
                     AddHandler .MyCursorLayout.MouseDown, AddressOf Me.ForwardPanelMouseDown
                     AddHandler .MyPotTitle.MouseDown, AddressOf Me.ForwardLabelMouseDown
-                    AddHandler .MyValueBox.MouseDown, AddressOf Me.ForwardTextBoxMouseDown
+                    AddHandler .MyPotValue.MouseDown, AddressOf Me.ForwardTextBoxMouseDown
                     AddHandler .MyCursor.MouseDown, AddressOf Me.HandleGaugeMouseDown
                     ControlsByKey.Add(potControl, b.MyKeyInCollection)
                     ContentPanel.Controls.Add(potControl)
