@@ -184,7 +184,7 @@ Public Class LogClass
             ' setting changes apply from the next file.
             If LogService.TicksToMilliseconds(dataCorrente.Ticks) - LogService.TicksToMilliseconds(LastStopAndRestartTime.Ticks) >= StopAndRestartIntervalValue * 1000 Then
                 Gestione_Log_End(primafinestra, ultimafinestra, True, "")
-                Gestione_Log_Start(LogService.LogParametersByMode(MYLOGMODE), primafinestra, ultimafinestra)
+                Gestione_Log_Start(LogService.MemIOArr(MYLOGMODE), primafinestra, ultimafinestra)
                 ' Set after Gestione_Log_Start, which had set it to the new InizioLog.
                 LastStopAndRestartTime = dataCorrente
             End If
