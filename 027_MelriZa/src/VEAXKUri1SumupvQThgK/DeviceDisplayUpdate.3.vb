@@ -86,10 +86,10 @@ Namespace VEAXKUri1SumupvQThgK
 
                     If (obj.IsVisible) Then
                         'MISIND is included in this tabs
-                        If (obj.DeviceKey <> "") Then
+                        If (obj.label <> "") Then
 
                             Dim CAN29val As String = ""
-                            If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).App_Extended_CAN_Id_Flag) Then
+                            If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).App_Extended_CAN_Id_Flag) Then
                                 CAN29val = " (29BIT)"
                             End If
 
@@ -101,22 +101,22 @@ Namespace VEAXKUri1SumupvQThgK
                                 str1 = ""
                                 str2 = ""
                                 Dim strTmp As String = ""
-                                If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).LineString_Application <> "ETHERNET") Then
+                                If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).LineString_Application <> "ETHERNET") Then
                                     ' Ethernet lines show no bit-rate part. Otherwise a bit rate
                                     ' of 500 with a bad rate state gives ",!500!".
-                                    strTmp = "," & str2 & Trim(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).Applied_BitRate_Application) & str2
+                                    strTmp = "," & str2 & Trim(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).Applied_BitRate_Application) & str2
                                 End If
-                                str3 = "ID " & SeparatoreFittizioInModRunning & " " & AppContext.AppContext.DeviceCatalog.F_CANK_Id("0x" & Hex(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).DB_AskBaseCANId_Application)) & "," & AppContext.AppContext.DeviceCatalog.F_CANK_Id("0x" & Hex(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).DB_AnswerBaseCANId_Application)) & CAN29val & "," & str1 & Trim(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).LineString_Application) & str1 & strTmp
+                                str3 = "ID " & SeparatoreFittizioInModRunning & " " & AppContext.AppContext.DeviceCatalog.F_CANK_Id("0x" & Hex(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).DB_AskBaseCANId_Application)) & "," & AppContext.AppContext.DeviceCatalog.F_CANK_Id("0x" & Hex(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).DB_AnswerBaseCANId_Application)) & CAN29val & "," & str1 & Trim(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).LineString_Application) & str1 & strTmp
                                 str4 = str6
                             Else
                                 ' Positive codes set the "?FW" marker and a tooltip header. Only
                                 ' codes 1 and 2 add detail lines. Zero or negative codes clear the
                                 ' tooltip and use "?".
-                                If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).SourceError > 0) Then
+                                If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).SourceError > 0) Then
                                     str6 = "FW error: "
-                                    Select Case (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).SourceError)
+                                    Select Case (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).SourceError)
                                         Case 1
-                                            str6 &= vbNewLine & "DEV FW ID:" & AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).SourceIDValue & vbNewLine & "ECU FW ID:" & AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).SourceErrorText
+                                            str6 &= vbNewLine & "DEV FW ID:" & AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).SourceIDValue & vbNewLine & "ECU FW ID:" & AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).SourceErrorText
                                         Case 2
                                             str6 &= vbNewLine & "DEV FW ID ?"
                                     End Select
@@ -129,8 +129,8 @@ Namespace VEAXKUri1SumupvQThgK
 
                                     ' If the static table address is not OK, the item is always
                                     ' shown in yellow and red, with the str5 marker in the text.
-                                    If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).StaticTableStartAddress.IsOK) Then
-                                        If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).LineState_Application = False) Then
+                                    If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).StaticTableStartAddress.IsOK) Then
+                                        If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).LineState_Application = False) Then
                                             ' A bad line state wraps the line name in "!" on both
                                             ' sides of the text.
                                             str1 = "!"
@@ -139,16 +139,16 @@ Namespace VEAXKUri1SumupvQThgK
                                             ' StoredText and StoredCount are updated only when
                                             ' their state is good, so they keep the last good
                                             ' value.
-                                            Calibration.CalibrationLoader.StoredText = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).LineString_Application
+                                            Calibration.CalibrationLoader.StoredText = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).LineString_Application
                                         End If
 
-                                        If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).BitRateState_Application = False) Then
+                                        If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).BitRateState_Application = False) Then
                                             str2 = "!"
                                         Else
                                             str2 = ""
-                                            Calibration.CalibrationLoader.StoredCount = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).BitRate_Application
+                                            Calibration.CalibrationLoader.StoredCount = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).BitRate_Application
                                         End If
-                                        If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).LineState_Application = False Or AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).BitRateState_Application = False) Then
+                                        If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).LineState_Application = False Or AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).BitRateState_Application = False) Then
                                             colorIn = Color.Yellow
                                             colorout = Color.Red
                                         Else
@@ -164,51 +164,51 @@ Namespace VEAXKUri1SumupvQThgK
                                             SeparatoreFittizio = "<->"
                                         End If
                                         Dim strTmp As String = ""
-                                        If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).LineString_Application <> "ETHERNET") Then
-                                            strTmp = "," & str2 & Trim(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).Applied_BitRate_Application) & str2
+                                        If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).LineString_Application <> "ETHERNET") Then
+                                            strTmp = "," & str2 & Trim(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).Applied_BitRate_Application) & str2
                                         End If
-                                        str3 = "ID " & SeparatoreFittizio & " " & AppContext.AppContext.DeviceCatalog.F_CANK_Id("0x" & Hex(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).DB_AskBaseCANId_Application)) & "," & AppContext.AppContext.DeviceCatalog.F_CANK_Id("0x" & Hex(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).DB_AnswerBaseCANId_Application)) & CAN29val & "," & str1 & Trim(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).LineString_Application) & str1 & strTmp
+                                        str3 = "ID " & SeparatoreFittizio & " " & AppContext.AppContext.DeviceCatalog.F_CANK_Id("0x" & Hex(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).DB_AskBaseCANId_Application)) & "," & AppContext.AppContext.DeviceCatalog.F_CANK_Id("0x" & Hex(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).DB_AnswerBaseCANId_Application)) & CAN29val & "," & str1 & Trim(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).LineString_Application) & str1 & strTmp
                                         str4 = str6
 
                                     Else
                                         colorIn = Color.Yellow
                                         colorout = Color.Red
 
-                                        If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).LineState_Application = False) Then
+                                        If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).LineState_Application = False) Then
                                             str1 = "!"
                                         Else
                                             str1 = ""
-                                            Calibration.CalibrationLoader.StoredText = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).LineString_Application
+                                            Calibration.CalibrationLoader.StoredText = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).LineString_Application
                                         End If
 
-                                        If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).BitRateState_Application = False) Then
+                                        If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).BitRateState_Application = False) Then
                                             str2 = "!"
                                         Else
                                             str2 = ""
-                                            Calibration.CalibrationLoader.StoredCount = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).BitRate_Application
+                                            Calibration.CalibrationLoader.StoredCount = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).BitRate_Application
                                         End If
                                         Dim strTmp As String = ""
-                                        If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).LineString_Application <> "ETHERNET") Then
-                                            strTmp = "," & str2 & Trim(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).Applied_BitRate_Application) & str2
+                                        If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).LineString_Application <> "ETHERNET") Then
+                                            strTmp = "," & str2 & Trim(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).Applied_BitRate_Application) & str2
                                         End If
-                                        str3 = "ID  " & str5 & "  " & AppContext.AppContext.DeviceCatalog.F_CANK_Id("0x" & Hex(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).DB_AskBaseCANId_Application)) & "," & AppContext.AppContext.DeviceCatalog.F_CANK_Id("0x" & Hex(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).DB_AnswerBaseCANId_Application)) & CAN29val & "," & str1 & Trim(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).LineString_Application) & str1 & strTmp
+                                        str3 = "ID  " & str5 & "  " & AppContext.AppContext.DeviceCatalog.F_CANK_Id("0x" & Hex(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).DB_AskBaseCANId_Application)) & "," & AppContext.AppContext.DeviceCatalog.F_CANK_Id("0x" & Hex(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).DB_AnswerBaseCANId_Application)) & CAN29val & "," & str1 & Trim(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).LineString_Application) & str1 & strTmp
                                         str4 = str6
                                     End If
                                 Else
-                                    If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).LineState_Application = False) Then
+                                    If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).LineState_Application = False) Then
                                         str1 = "!"
                                     Else
                                         str1 = ""
-                                        Calibration.CalibrationLoader.StoredText = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).LineString_Application
+                                        Calibration.CalibrationLoader.StoredText = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).LineString_Application
                                     End If
 
-                                    If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).BitRateState_Application = False) Then
+                                    If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).BitRateState_Application = False) Then
                                         str2 = "!"
                                     Else
                                         str2 = ""
-                                        Calibration.CalibrationLoader.StoredCount = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).BitRate_Application
+                                        Calibration.CalibrationLoader.StoredCount = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).BitRate_Application
                                     End If
-                                    If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).LineState_Application = False Or AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).BitRateState_Application = False) Then
+                                    If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).LineState_Application = False Or AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).BitRateState_Application = False) Then
                                         colorIn = Color.Yellow
                                         colorout = Color.Red
                                     Else
@@ -216,10 +216,10 @@ Namespace VEAXKUri1SumupvQThgK
                                         colorout = Color.Black
                                     End If
                                     Dim strTmp As String = ""
-                                    If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).LineString_Application <> "ETHERNET") Then
-                                        strTmp = "," & str2 & Trim(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).Applied_BitRate_Application) & str2
+                                    If (AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).LineString_Application <> "ETHERNET") Then
+                                        strTmp = "," & str2 & Trim(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).Applied_BitRate_Application) & str2
                                     End If
-                                    str3 = "ID  " & str5 & "  " & AppContext.AppContext.DeviceCatalog.F_CANK_Id("0x" & Hex(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).DB_AskBaseCANId_Application)) & "," & AppContext.AppContext.DeviceCatalog.F_CANK_Id("0x" & Hex(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).DB_AnswerBaseCANId_Application)) & CAN29val & "," & str1 & Trim(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.DeviceKey).LineString_Application) & str1 & strTmp
+                                    str3 = "ID  " & str5 & "  " & AppContext.AppContext.DeviceCatalog.F_CANK_Id("0x" & Hex(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).DB_AskBaseCANId_Application)) & "," & AppContext.AppContext.DeviceCatalog.F_CANK_Id("0x" & Hex(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).DB_AnswerBaseCANId_Application)) & CAN29val & "," & str1 & Trim(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(obj.label).LineString_Application) & str1 & strTmp
                                     str4 = str6
 
                                 End If

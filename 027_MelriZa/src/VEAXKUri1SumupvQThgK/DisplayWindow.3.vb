@@ -47,8 +47,8 @@ Partial Friend Class DisplayController
         Select Case tipo
             Case 1
                 ' The key is built from the same ID, so the cache entry and its key match.
-                gn = CalibrationTools.NextControlId(Index) : KeyInCollection = CalibrationTools.BuildTimestampedId(Index, gn)
-                Dim cCt As CtrlWinClass = New CtrlWinClass With {.MyKeyInCollection = KeyInCollection, .windowindex = Index, .ID = gn, .OrdineScritturaPerLogStoreEChart = gn, .tipo = tipo, .CustomTitleForeColor = MelriZaCommonModule.FontForeColor, .CustomTitleBackColor = MelriZaCommonModule.FontBackColor, .CustomValueForecolor = MelriZaCommonModule.CellPadding, .CustomValueBackcolor = MelriZaCommonModule.CellSpacing}
+                gn = CalibrationTools.NextControlId(FormIndex) : KeyInCollection = CalibrationTools.BuildTimestampedId(FormIndex, gn)
+                Dim cCt As CtrlWinClass = New CtrlWinClass With {.MyKeyInCollection = KeyInCollection, .windowindex = FormIndex, .ID = gn, .OrdineScritturaPerLogStoreEChart = gn, .tipo = tipo, .CustomTitleForeColor = MelriZaCommonModule.FontForeColor, .CustomTitleBackColor = MelriZaCommonModule.FontBackColor, .CustomValueForecolor = MelriZaCommonModule.CellPadding, .CustomValueBackcolor = MelriZaCommonModule.CellSpacing}
                 fnt = New Font(MelriZaCommonModule.FontDefaultNew.Name, MelriZaCommonModule.FontDefaultNew.Size)
                 ' The control is marked not updatable until it is fully configured. It becomes
                 ' updatable just before it enters the cache.
@@ -59,13 +59,13 @@ Partial Friend Class DisplayController
 
                 ' Text and curve/map elements use sampling -1, while channel-bound elements use 0.
                 cCt.CustomTitle = "TEXT" : cCt.SamplingType = CType(-1, SamplingTypes)
-                cCt.CtrlAggiornabile = True : MelriZaCommonModule.ControlCache(Index).Add(cCt.ID, cCt) : BuildControl(cCt)
+                cCt.CtrlAggiornabile = True : MelriZaCommonModule.ControlCache(FormIndex).Add(cCt.ID, cCt) : BuildControl(cCt)
 
                 Dim acc As Boolean = True : Dim lingr As Integer = -1 : Dim addallgrid As Boolean = False
                 AggiungiAllaGriglia(acc, cCt, lingr, addallgrid, True, True)
                 ' Every new control is selected, so a batch ends with all of its controls
                 ' selected.
-                PushRedoState(cCt) : cCt.Selected = True : UltimoControlloSelezionato(Index)
+                PushRedoState(cCt) : cCt.Selected = True : UltimoControlloSelezionato(FormIndex)
 
             Case 2, 4, 5
                 MelriZaCommonModule.CurrentConfig.SourceText = CalibrationLoader.StoredText
@@ -85,22 +85,22 @@ Partial Friend Class DisplayController
 
                 ' The flag is saved, forced True for the dialog and restored afterwards.
                 ' RetryCount carries the window index into frmDeviceChannel.
-                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : MelriZaCommonModule.RetryCount = Index : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
+                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : MelriZaCommonModule.RetryCount = FormIndex : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
                 ' On cancel this branch exits and skips the common refresh at the end. If
                 ' setCurrentDtb fails, no control is added but the refresh still runs.
                 If MelriZaCommonModule.CurrentConfig.ChFormChannel <> "" And MelriZaCommonModule.ColumnDefinitions(0).Name <> "" Then
                     Dim fm As String = ""
 
-                    If MelriZaCommonModule.FormStates(Index).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
-                        CalibrationTools.LoadColorSettings(MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
+                    If MelriZaCommonModule.FormStates(FormIndex).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
+                        CalibrationTools.LoadColorSettings(MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
                         Dim pre As Boolean = False
-                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, MelriZaCommonModule.CurrentConfig.ChFormDevice, fm)
+                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, MelriZaCommonModule.CurrentConfig.ChFormDevice, fm)
                         gn = 0
                         Dim newid As Integer, KeyInCollectio1 As String
                         For i As Integer = 0 To UBound(MelriZaCommonModule.ColumnDefinitions)
-                            newid = CalibrationTools.NextControlId(Index) : KeyInCollectio1 = CalibrationTools.BuildTimestampedId(Index, newid)
+                            newid = CalibrationTools.NextControlId(FormIndex) : KeyInCollectio1 = CalibrationTools.BuildTimestampedId(FormIndex, newid)
                             ' AlignToDB is true only when CacheAligBaseTo is 1.
-                            Dim cCt As CtrlWinClass = New CtrlWinClass With {.AlignToDB = (MelriZaCommonModule.CacheAligBaseTo = 1), .MyKeyInCollection = KeyInCollectio1, .windowindex = Index, .ID = newid, .OrdineScritturaPerLogStoreEChart = newid, .tipo = tipo}
+                            Dim cCt As CtrlWinClass = New CtrlWinClass With {.AlignToDB = (MelriZaCommonModule.CacheAligBaseTo = 1), .MyKeyInCollection = KeyInCollectio1, .windowindex = FormIndex, .ID = newid, .OrdineScritturaPerLogStoreEChart = newid, .tipo = tipo}
                             Select Case tipo
                                 Case 4 : cCt.LedOrGaugeOrCustomControlSize = 27
                                 Case 5 : cCt.LedOrGaugeOrCustomControlSize = 300
@@ -120,18 +120,18 @@ Partial Friend Class DisplayController
                                 If AppContext.Devices(0).ECTCommObj.DevIDVAR(fm).ElfOriented Then cCt.VarAddressAndSize.VarSource.Type = CType(3, AddressType) Else cCt.VarAddressAndSize.VarSource.Type = CType(2, AddressType)
                             End If
 
-                            CalibrationTools.ApplyMeasureColors(MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
-                            CalibrationTools.ApplyValueColors(MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
+                            CalibrationTools.ApplyMeasureColors(MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
+                            CalibrationTools.ApplyValueColors(MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
                             ' The real address is resolved only after the channel fields above are
                             ' filled in.
                             LoadChannelFromDatabase(cCt) : AppContext.Devices(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(MelriZaCommonModule.IsGridVisible, cCt)
                             ' SamplingType is set after LoadControlFromDatabase, so the database
                             ' load cannot change it.
-                            CalibrationTools.LoadControlFromDatabase(cCt, False, loadedFromDb) : cCt.SamplingType = CType(0, SamplingTypes) : cCt.CtrlAggiornabile = True : MelriZaCommonModule.ControlCache(Index).Add(cCt.ID, cCt) : BuildControl(cCt)
+                            CalibrationTools.LoadControlFromDatabase(cCt, False, loadedFromDb) : cCt.SamplingType = CType(0, SamplingTypes) : cCt.CtrlAggiornabile = True : MelriZaCommonModule.ControlCache(FormIndex).Add(cCt.ID, cCt) : BuildControl(cCt)
                             Select Case tipo
                                 Case 5
                                     ' Gauge scaling runs after the control is cached and built.
-                                    PollingModule.ComputeGaugeScale(Index, cCt)
+                                    PollingModule.ComputeGaugeScale(FormIndex, cCt)
                             End Select
 
                             Dim acc2 As Boolean = True : Dim lingr As Integer = -1 : Dim addallgrid As Boolean = False
@@ -151,7 +151,7 @@ Partial Friend Class DisplayController
                             If (_dragStartY + Dimmi.Height) > ContentPanel.Height - ChartPane.HeightOfTaskBar() - 0 Then
                                 _dragStartY = ybase : _dragStartX += gn : _dragStartX = CalibrationTools.SnapToNearestEightMultiple(_dragStartX) : gn = 0
                             End If
-                            PushRedoState(cCt) : cCt.Selected = True : UltimoControlloSelezionato(Index)
+                            PushRedoState(cCt) : cCt.Selected = True : UltimoControlloSelezionato(FormIndex)
                             ' Any new log-grid entry triggers the log column rebuild at the end.
                             If LogService.AggiungiAllaGrigliadefgrid(cCt, False, False) Then AddresBaseCompleteListChanged = True
                         Next i
@@ -175,18 +175,18 @@ Partial Friend Class DisplayController
                 MelriZaCommonModule.ColumnDefinitions = New MelriZaCommonModule.ColumnDefinition(0) {}
                 MelriZaCommonModule.ColumnDefinitions(0).Reset()
 
-                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : MelriZaCommonModule.RetryCount = Index : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
+                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : MelriZaCommonModule.RetryCount = FormIndex : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
                 If MelriZaCommonModule.CurrentConfig.ChFormDevice <> "" And MelriZaCommonModule.ColumnDefinitions(0).Name <> "" Then
                     Dim fm As String = ""
 
-                    If MelriZaCommonModule.FormStates(Index).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
+                    If MelriZaCommonModule.FormStates(FormIndex).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
                         Dim pre As Boolean = False
-                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, MelriZaCommonModule.CurrentConfig.ChFormDevice, fm)
+                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, MelriZaCommonModule.CurrentConfig.ChFormDevice, fm)
                         gn = 0
                         Dim newid As Integer, KeyInCollectio1 As String
                         For i As Integer = 0 To UBound(MelriZaCommonModule.ColumnDefinitions)
-                            newid = CalibrationTools.NextControlId(Index) : KeyInCollectio1 = CalibrationTools.BuildTimestampedId(Index, newid)
-                            Dim cCt As CtrlWinClass = New CtrlWinClass With {.AlignToDB = (MelriZaCommonModule.CacheAligBaseTo = 1), .MyKeyInCollection = KeyInCollectio1, .windowindex = Index, .ID = newid, .OrdineScritturaPerLogStoreEChart = newid, .tipo = tipo, .CustomTitleForeColor = MelriZaCommonModule.FontForeColor, .CustomTitleBackColor = MelriZaCommonModule.FontBackColor, .CustomValueForecolor = MelriZaCommonModule.CellPadding, .CustomValueBackcolor = MelriZaCommonModule.CellSpacing}
+                            newid = CalibrationTools.NextControlId(FormIndex) : KeyInCollectio1 = CalibrationTools.BuildTimestampedId(FormIndex, newid)
+                            Dim cCt As CtrlWinClass = New CtrlWinClass With {.AlignToDB = (MelriZaCommonModule.CacheAligBaseTo = 1), .MyKeyInCollection = KeyInCollectio1, .windowindex = FormIndex, .ID = newid, .OrdineScritturaPerLogStoreEChart = newid, .tipo = tipo, .CustomTitleForeColor = MelriZaCommonModule.FontForeColor, .CustomTitleBackColor = MelriZaCommonModule.FontBackColor, .CustomValueForecolor = MelriZaCommonModule.CellPadding, .CustomValueBackcolor = MelriZaCommonModule.CellSpacing}
                             fnt = New Font(MelriZaCommonModule.FontDefaultNew.Name, MelriZaCommonModule.FontDefaultNew.Size) : cCt.Fonte = fnt : cCt.posx = _dragStartX * AppContext.STDgriglayoutwidth : cCt.posy = _dragStartY * AppContext.STDgriglayouthight : cCt.CtrlAggiornabile = False
                             cCt.CustomTitlePosition = 0 : cCt.CustomAuxiliaryTextPosition = 0
                             cCt.PotSliderID = 7 : cCt.PotSliderOrientation = 1
@@ -198,12 +198,12 @@ Partial Friend Class DisplayController
                                 If AppContext.Devices(0).ECTCommObj.DevIDVAR(fm).ElfOriented Then cCt.VarAddressAndSize.VarSource.Type = CType(3, AddressType) Else cCt.VarAddressAndSize.VarSource.Type = CType(2, AddressType)
                             End If
 
-                            CalibrationTools.ApplyMeasureColors(MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
-                            CalibrationTools.ApplyValueColors(MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
+                            CalibrationTools.ApplyMeasureColors(MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
+                            CalibrationTools.ApplyValueColors(MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
                             LoadChannelFromDatabase(cCt) : AppContext.Devices(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(MelriZaCommonModule.IsGridVisible, cCt)
-                            CalibrationTools.LoadControlFromDatabase(cCt, False, loadedFromDb) : cCt.SamplingType = CType(0, SamplingTypes) : cCt.CtrlAggiornabile = True : MelriZaCommonModule.ControlCache(Index).Add(cCt.ID, cCt) : BuildControl(cCt)
+                            CalibrationTools.LoadControlFromDatabase(cCt, False, loadedFromDb) : cCt.SamplingType = CType(0, SamplingTypes) : cCt.CtrlAggiornabile = True : MelriZaCommonModule.ControlCache(FormIndex).Add(cCt.ID, cCt) : BuildControl(cCt)
                             ' The knob range is computed after the control is cached and built.
-                            KnobController.RecalculateKnobRange(Index, cCt)
+                            KnobController.RecalculateKnobRange(FormIndex, cCt)
 
                             Dim acc2 As Boolean = True : Dim lingr As Integer = -1 : Dim addallgrid As Boolean = False
                             AggiungiAllaGriglia(acc2, cCt, lingr, addallgrid, True, True)
@@ -215,7 +215,7 @@ Partial Friend Class DisplayController
                             If (_dragStartY + Dimmi.Height) > ContentPanel.Height - ChartPane.HeightOfTaskBar() - 0 Then
                                 _dragStartY = ybase : _dragStartX += gn : _dragStartX = CalibrationTools.SnapToNearestEightMultiple(_dragStartX) : gn = 0
                             End If
-                            PushRedoState(cCt) : cCt.Selected = True : UltimoControlloSelezionato(Index)
+                            PushRedoState(cCt) : cCt.Selected = True : UltimoControlloSelezionato(FormIndex)
                             If LogService.AggiungiAllaGrigliadefgrid(cCt, False, False) Then AddresBaseCompleteListChanged = True
                         Next i
                     End If
@@ -225,14 +225,14 @@ Partial Friend Class DisplayController
 
             Case 103 To 105
                 ' The per-window device state is reset before the new list is chosen.
-                MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
+                MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
                 Dim lastTop As Integer = -1
                 _dragStartX = 0
                 _dragStartY = 0
                 ' This places the new lists below the existing control with the greatest Top,
                 ' which is not necessarily the one with the greatest bottom. With an empty cache
                 ' the position stays at 0,0. On equal Top values the first one seen is kept.
-                For Each existingCtrl As CtrlWinClass In MelriZaCommonModule.ControlCache(Index).Values
+                For Each existingCtrl As CtrlWinClass In MelriZaCommonModule.ControlCache(FormIndex).Values
                     Dim existing As New Control
                     TryGetControl(existingCtrl.MyKeyInCollection, found, existing)
                     If found Then
@@ -253,11 +253,11 @@ Partial Friend Class DisplayController
                 ' Calibrations are shown in the dialog, preselected from this window's stored
                 ' descriptor and calibration.
                 MelriZaCommonModule.CurrentConfig.ShowCalibrations = True
-                MelriZaCommonModule.CurrentConfig.Descriptor = MelriZaCommonModule.FormStates(Index).Base.Descriptor
+                MelriZaCommonModule.CurrentConfig.Descriptor = MelriZaCommonModule.FormStates(FormIndex).Base.Descriptor
                 ' The dialog index is 0-based and the stored one is 1-based, so a stored 3
                 ' preselects index 2. The value is converted back at the write-back below.
-                MelriZaCommonModule.CurrentConfig.CalibrationIndex = MelriZaCommonModule.FormStates(Index).Base.Calibration1BasedIndex - 1
-                MelriZaCommonModule.CurrentConfig.DescriptorCategory = MelriZaCommonModule.FormStates(Index).Base.DescriptorCategory
+                MelriZaCommonModule.CurrentConfig.CalibrationIndex = MelriZaCommonModule.FormStates(FormIndex).Base.Calibration1BasedIndex - 1
+                MelriZaCommonModule.CurrentConfig.DescriptorCategory = MelriZaCommonModule.FormStates(FormIndex).Base.DescriptorCategory
                 Select Case tipo
                     Case 103
                         MelriZaCommonModule.CurrentConfig.TableName = "CalibrationValues"
@@ -273,7 +273,7 @@ Partial Friend Class DisplayController
                 MelriZaCommonModule.ColumnDefinitions = New MelriZaCommonModule.ColumnDefinition(0) {}
                 MelriZaCommonModule.ColumnDefinitions(0).Reset()
 
-                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : MelriZaCommonModule.RetryCount = Index : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
+                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : MelriZaCommonModule.RetryCount = FormIndex : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
 
                 ' If no device was picked, nothing is added. Unlike the other branches this does
                 ' not exit, so the common refresh after the Select still runs.
@@ -281,35 +281,35 @@ Partial Friend Class DisplayController
 
                     Dim fm As String = ""
                     Dim pre As Boolean = False
-                    DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, MelriZaCommonModule.CurrentConfig.ChFormDevice, fm)
+                    DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, MelriZaCommonModule.CurrentConfig.ChFormDevice, fm)
                     ' isElf decides both the accept rule below and the address type of each list.
                     Dim isElf As Boolean = AppContext.Devices(0).ECTCommObj.DevIDVAR(fm).ElfOriented
                     ' ELF-oriented devices must return a channel name. Other devices must return a
                     ' Position of 0 or more.
                     If MelriZaCommonModule.CurrentConfig.ChFormDevice <> "" And ((MelriZaCommonModule.ColumnDefinitions(0).Name <> "" And isElf) Or (MelriZaCommonModule.ColumnDefinitions(0).Position >= 0 And Not isElf)) Then
-                        If MelriZaCommonModule.FormStates(Index).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
-                            CalibrationTools.LoadColorSettings(MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
+                        If MelriZaCommonModule.FormStates(FormIndex).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
+                            CalibrationTools.LoadColorSettings(MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
                             Dim dtbbase As DataTable
                             Select Case tipo
-                                Case 103 : dtbbase = MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationValues")
-                                Case 104 : dtbbase = MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationCurves")
-                                Case 105 : dtbbase = MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationMaps")
+                                Case 103 : dtbbase = MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationValues")
+                                Case 104 : dtbbase = MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationCurves")
+                                Case 105 : dtbbase = MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationMaps")
                                 Case Else : Exit Sub
                             End Select
                             ' These values are written back to the window base, which is what the
                             ' next call reads at the top of this branch to preselect the same
                             ' device and calibration.
-                            MelriZaCommonModule.FormStates(Index).CalibrationListType = tipo
-                            MelriZaCommonModule.FormStates(Index).Base.DeviceCompleFileName_full = MelriZaCommonModule.CurrentConfig.ChFormDevice
-                            MelriZaCommonModule.FormStates(Index).Base.DeviceShortName_base = MelriZaCommonModule.CurrentConfig.DeviceShortName
-                            If fm <> "" Then MelriZaCommonModule.FormStates(Index).Base.Devicename = AppContext.Devices(0).ECTCommObj.DevIDVAR(fm).GetDeviceKeyWithOrWithoutMultiDeviceId()
-                            MelriZaCommonModule.FormStates(Index).Base.Descriptor = MelriZaCommonModule.CurrentConfig.Descriptor
-                            MelriZaCommonModule.FormStates(Index).Base.Calibration1BasedIndex = MelriZaCommonModule.CurrentConfig.CalibrationIndex + 1
-                            MelriZaCommonModule.FormStates(Index).Base.DescriptorCategory = MelriZaCommonModule.CurrentConfig.DescriptorCategory
+                            MelriZaCommonModule.FormStates(FormIndex).CalibrationListType = tipo
+                            MelriZaCommonModule.FormStates(FormIndex).Base.DeviceCompleFileName_full = MelriZaCommonModule.CurrentConfig.ChFormDevice
+                            MelriZaCommonModule.FormStates(FormIndex).Base.DeviceShortName_base = MelriZaCommonModule.CurrentConfig.DeviceShortName
+                            If fm <> "" Then MelriZaCommonModule.FormStates(FormIndex).Base.Devicename = AppContext.Devices(0).ECTCommObj.DevIDVAR(fm).GetDeviceKeyWithOrWithoutMultiDeviceId()
+                            MelriZaCommonModule.FormStates(FormIndex).Base.Descriptor = MelriZaCommonModule.CurrentConfig.Descriptor
+                            MelriZaCommonModule.FormStates(FormIndex).Base.Calibration1BasedIndex = MelriZaCommonModule.CurrentConfig.CalibrationIndex + 1
+                            MelriZaCommonModule.FormStates(FormIndex).Base.DescriptorCategory = MelriZaCommonModule.CurrentConfig.DescriptorCategory
                             gn = 0
                             Dim newid As Integer
                             For i As Integer = 0 To UBound(MelriZaCommonModule.ColumnDefinitions)
-                                newid = CalibrationTools.NextControlId(Index) : KeyInCollection = CalibrationTools.BuildTimestampedId(Index, newid)
+                                newid = CalibrationTools.NextControlId(FormIndex) : KeyInCollection = CalibrationTools.BuildTimestampedId(FormIndex, newid)
                                 Dim cCt As CtrlWinClass = New CtrlWinClass
                                 Dim cDevice As String = "", cEntity As String = "", cVariable As String = ""
                                 AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(MelriZaCommonModule.CurrentConfig.ChFormDevice, cDevice, cEntity, cVariable)
@@ -329,7 +329,7 @@ Partial Friend Class DisplayController
                                     cCt.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible) = MelriZaCommonModule.ColumnDefinitions(i).Offset
                                 End If
                                 cCt.MyKeyInCollection = KeyInCollection
-                                cCt.windowindex = Index
+                                cCt.windowindex = FormIndex
                                 cCt.ID = newid
                                 cCt.OrdineScritturaPerLogStoreEChart = newid
                                 cCt.tipo = tipo
@@ -338,7 +338,7 @@ Partial Friend Class DisplayController
                                 cCt.CtrlAggiornabile = False
                                 ' Here the calibration data is loaded before PushUndoState, so the
                                 ' undo snapshot already holds it.
-                                TryLoadCalibration(AppContext.SendErrorOrReport, cCt, dtbbase, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, fm)
+                                TryLoadCalibration(AppContext.SendErrorOrReport, cCt, dtbbase, MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, fm)
                                 PushUndoState(cCt)
                                 AppContext.Devices(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(MelriZaCommonModule.IsGridVisible, cCt)
                                 Select Case tipo
@@ -354,7 +354,7 @@ Partial Friend Class DisplayController
                                 ' layout reset.
                                 cCt.CalibrationArray_First_Run = True
                                 cCt.CalibrationArray_Reset_Layout = True
-                                MelriZaCommonModule.ControlCache(Index).Add(cCt.ID, cCt) : BuildControl(cCt)
+                                MelriZaCommonModule.ControlCache(FormIndex).Add(cCt.ID, cCt) : BuildControl(cCt)
                                 Dim acc3 As Boolean = True : Dim lingr As Integer = -1 : Dim addallgrid As Boolean = False
                                 AggiungiAllaGriglia(acc3, cCt, lingr, addallgrid, True, True)
                                 Dim Dimmi As New Control : TryGetControl(cCt.MyKeyInCollection, CorForm2, Dimmi)
@@ -363,13 +363,13 @@ Partial Friend Class DisplayController
                                 ' stacking downward.
                                 _dragStartY = _dragStartY + Dimmi.Height + 1
                                 _dragStartY = CalibrationTools.SnapToNearestEightValue(_dragStartY)
-                                PushRedoState(cCt) : cCt.Selected = True : UltimoControlloSelezionato(Index)
+                                PushRedoState(cCt) : cCt.Selected = True : UltimoControlloSelezionato(FormIndex)
                                 If LogService.AggiungiAllaGrigliadefgrid(cCt, False, False) Then AddresBaseCompleteListChanged = True
                                 ' The calibration entry is built and sent only when the window
                                 ' holds exactly one object.
-                                If MelriZaCommonModule.FormStates(Index).QuantitaOggettiFinestra = 1 Then
-                                    CalibrationTools.BuildCalibrationEntry(Index)
-                                    CalibrationNotifier.SendCalibrationDataToMainMenu(MelriZaCommonModule.FormStates(Index).CalibrazionePassaggio, 1000, Nothing)
+                                If MelriZaCommonModule.FormStates(FormIndex).QuantitaOggettiFinestra = 1 Then
+                                    CalibrationTools.BuildCalibrationEntry(FormIndex)
+                                    CalibrationNotifier.SendCalibrationDataToMainMenu(MelriZaCommonModule.FormStates(FormIndex).CalibrazionePassaggio, 1000, Nothing)
                                 End If
                             Next i
                         End If
@@ -396,10 +396,10 @@ Partial Friend Class DisplayController
                 MelriZaCommonModule.ColumnDefinitions = New MelriZaCommonModule.ColumnDefinition(0) {}
                 MelriZaCommonModule.ColumnDefinitions(0).Reset()
 
-                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : MelriZaCommonModule.RetryCount = Index : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
+                Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : MelriZaCommonModule.RetryCount = FormIndex : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
                 If MelriZaCommonModule.CurrentConfig.ChFormDevice <> "" Then
-                    Dim newid As Integer = CalibrationTools.NextControlId(Index) : KeyInCollection = CalibrationTools.BuildTimestampedId(Index, newid)
-                    Dim cCt As CtrlWinClass = New CtrlWinClass With {.MyKeyInCollection = KeyInCollection, .windowindex = Index, .ID = newid, .OrdineScritturaPerLogStoreEChart = newid, .tipo = tipo, .CustomTitleForeColor = MelriZaCommonModule.FontForeColor, .CustomTitleBackColor = MelriZaCommonModule.FontBackColor, .CustomValueForecolor = MelriZaCommonModule.CellPadding, .CustomValueBackcolor = MelriZaCommonModule.CellSpacing}
+                    Dim newid As Integer = CalibrationTools.NextControlId(FormIndex) : KeyInCollection = CalibrationTools.BuildTimestampedId(FormIndex, newid)
+                    Dim cCt As CtrlWinClass = New CtrlWinClass With {.MyKeyInCollection = KeyInCollection, .windowindex = FormIndex, .ID = newid, .OrdineScritturaPerLogStoreEChart = newid, .tipo = tipo, .CustomTitleForeColor = MelriZaCommonModule.FontForeColor, .CustomTitleBackColor = MelriZaCommonModule.FontBackColor, .CustomValueForecolor = MelriZaCommonModule.CellPadding, .CustomValueBackcolor = MelriZaCommonModule.CellSpacing}
                     Dim fnt1 As Font = New Font(MelriZaCommonModule.FontDefaultNew.Name, MelriZaCommonModule.FontDefaultNew.Size)
                     cCt.Fonte = fnt1
                     cCt.posx = _dragStartX * AppContext.STDgriglayoutwidth
@@ -425,14 +425,14 @@ Partial Friend Class DisplayController
 
                     ' The database is selected from the value built by DbMis_set. If it fails, no
                     ' undo state is pushed and no control is added.
-                    If MelriZaCommonModule.FormStates(Index).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, cCt.DbMisCompleto_get(), AppContext.DeviceCatalog) = True Then
+                    If MelriZaCommonModule.FormStates(FormIndex).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, cCt.DbMisCompleto_get(), AppContext.DeviceCatalog) = True Then
                         ' Undo is pushed only once the database is selected.
                         PushUndoState(cCt)
                         Dim pre As Boolean = False
-                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, cCt.DbMisCompleto_get(), fm)
+                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, cCt.DbMisCompleto_get(), fm)
                         cCt.DbMisBasePuro_set(fm)
-                        CalibrationTools.ApplyMeasureColors(MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
-                        CalibrationTools.ApplyValueColors(MelriZaCommonModule.FormStates(Index).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
+                        CalibrationTools.ApplyMeasureColors(MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
+                        CalibrationTools.ApplyValueColors(MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, cCt)
                         cCt.CustomTitle = "0x0"
                         cCt.VarAddressAndSize.VarSource.Type = CType(1, AddressType)
                         ' The address is computed with the type-1 setting made just above.
@@ -444,10 +444,10 @@ Partial Friend Class DisplayController
                             cCt.EsponenteBase2NByteMemDumpRiga = 4
                         End If
                         cCt.SamplingType = CType(0, SamplingTypes)
-                        cCt.CtrlAggiornabile = True : MelriZaCommonModule.ControlCache(Index).Add(cCt.ID, cCt) : BuildControl(cCt)
+                        cCt.CtrlAggiornabile = True : MelriZaCommonModule.ControlCache(FormIndex).Add(cCt.ID, cCt) : BuildControl(cCt)
                         Dim acc1 As Boolean = True : Dim lingr As Integer = -1 : Dim addallgrid As Boolean = False
                         AggiungiAllaGriglia(acc1, cCt, lingr, addallgrid, True, True)
-                        PushRedoState(cCt) : cCt.Selected = True : UltimoControlloSelezionato(Index)
+                        PushRedoState(cCt) : cCt.Selected = True : UltimoControlloSelezionato(FormIndex)
                         If LogService.AggiungiAllaGrigliadefgrid(cCt, False, False) Then AddresBaseCompleteListChanged = True
                     End If
                 Else
@@ -457,7 +457,7 @@ Partial Friend Class DisplayController
         End Select
         ' This tail runs for every tipo that did not exit above.
         ResetState(False)
-        CalibrationTools.UpdateCommunicationEnabled(Index)
+        CalibrationTools.UpdateCommunicationEnabled(FormIndex)
         KnobController.HandleKnobLinkState()
         AggiornaCategorie()
         Modified = True
@@ -476,7 +476,7 @@ Partial Friend Class DisplayController
         ' Log columns are rebuilt only when a control was added to the log grid and logging is on
         ' for this window.
         If AddresBaseCompleteListChanged Then
-            If MelriZaCommonModule.FormStates(Index).LogEnable Then LogService.RebuildLogColumns(MelriZaCommonModule.ItemControllers(Index).IsFlagged)
+            If MelriZaCommonModule.FormStates(FormIndex).LogEnable Then LogService.RebuildLogColumns(MelriZaCommonModule.ItemControllers(FormIndex).IsFlagged)
         End If
         UpdateOutsideControls(True, False)
         UpdateStackedControls(True)

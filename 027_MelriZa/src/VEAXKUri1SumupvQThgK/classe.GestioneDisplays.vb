@@ -322,7 +322,7 @@ Partial Friend Class DisplayController
             found = False
             For Each ctrl In ControlCache(FormIndex).Values
                 If ctrl.CtrlAggiornabile Then
-                    If ctrl.DbMisBasePuro_get = LineConfigs(i).MeasureName Then
+                    If ctrl.DbMisBasePuro_get = LineConfigs(i).label Then
                         found = True
                         Exit For
                     End If
@@ -342,7 +342,7 @@ Partial Friend Class DisplayController
         For i = 1 To UBound(LineConfigs)
             For Each ctrl In ControlCache(FormIndex).Values
                 If ctrl.CtrlAggiornabile Then
-                    If ctrl.DbMisBasePuro_get = LineConfigs(i).MeasureName Then
+                    If ctrl.DbMisBasePuro_get = LineConfigs(i).label Then
                         ctrl.CommIdListIndex = i
                     End If
                 End If

@@ -478,6 +478,11 @@ Partial Friend Module MelriZaCommonModule
         Public Caption As String
         Public Width As Integer
         Public IsVisible As Boolean
+        ' a display window's device line: its device key, backup-read group, label shown and status-bar item
+        Public label As String
+        Public BackUpReadStatus As Integer
+        Public DisplayLabel As String
+        Public StatusItemIndex As Integer
     End Structure
 
     Public Structure Margins
