@@ -866,8 +866,8 @@ Public Class LogClass
         End If
         ' Clamped between the polling interval and 60000 s. Example: with a 50 ms polling
         ' interval, 0.01 s or an empty field becomes 0.05 s.
-        If LogTime < ApplicationRuntime.PollingModule.GetPollingInterval() / 1000 Then
-            LogTime = ApplicationRuntime.PollingModule.GetPollingInterval() / 1000
+        If LogTime < MainWindow.MainWindowModule.UpdateIntervalMs / 1000 Then
+            LogTime = MainWindow.MainWindowModule.UpdateIntervalMs / 1000
         ElseIf LogTime > 60000 Then
             LogTime = 60000
         End If
@@ -878,8 +878,8 @@ Public Class LogClass
             AlternativeLogTime = 0
         End If
 
-        If AlternativeLogTime < ApplicationRuntime.PollingModule.GetPollingInterval() / 1000 Then
-            AlternativeLogTime = ApplicationRuntime.PollingModule.GetPollingInterval() / 1000
+        If AlternativeLogTime < MainWindow.MainWindowModule.UpdateIntervalMs / 1000 Then
+            AlternativeLogTime = MainWindow.MainWindowModule.UpdateIntervalMs / 1000
         ElseIf AlternativeLogTime > 60000 Then
             AlternativeLogTime = 60000
         End If
