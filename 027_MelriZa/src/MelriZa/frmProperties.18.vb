@@ -24,7 +24,7 @@ Partial Public Class frmProperties
         ' is changed.
         If ItemControllers(CalibrationTools.GetActiveWindowIndex()).Selezionati > 1 Then Exit Sub
         Select Case FormController.ActiveControl.tipo
-            Case CtrlWinClass.CtrlTypeENUM.CTRL_TIPO_MEM, CtrlWinClass.CtrlTypeENUM.CTRL_TIPO_MEMDUMP
+            Case enumDisplayObjectType.TIPO_INDIRIZZO_MEMORIA, enumDisplayObjectType.TIPO_MEMORY_DUMP
 
                 Dim NomeBase As String
                 ' The base name is read from row 3 of the main grid, in the value column.
@@ -153,17 +153,17 @@ Partial Public Class frmProperties
         ' path below; zero does nothing.
         If ItemControllers(finestra).Selezionati = 1 Then
             Select Case FormController.ActiveControl.tipo
-                Case CtrlWinClass.CtrlTypeENUM.CTRL_TIPO_TESTO
+                Case enumDisplayObjectType.TIPO_TESTO
                     ConfiguraContenitoriPropertyPage(True, False, True, False, False, False, False, False, False)
-                Case CtrlWinClass.CtrlTypeENUM.CTRL_TIPO_MIS
+                Case enumDisplayObjectType.TIPO_MISURE
                     ' For measure and memory controls, TralasciaGrafica switches off the third and
                     ' seventh containers.
                     ConfiguraContenitoriPropertyPage(True, True, Not TralasciaGrafica, False, False, False, Not TralasciaGrafica, True, True)
-                Case CtrlWinClass.CtrlTypeENUM.CTRL_TIPO_MEM
+                Case enumDisplayObjectType.TIPO_INDIRIZZO_MEMORIA
                     ConfiguraContenitoriPropertyPage(True, True, Not TralasciaGrafica, False, False, False, Not TralasciaGrafica, False, True)
-                Case CtrlWinClass.CtrlTypeENUM.CTRL_TIPO_MEMDUMP
+                Case enumDisplayObjectType.TIPO_MEMORY_DUMP
                     ConfiguraContenitoriPropertyPage(True, False, True, False, False, False, False, False, False)
-                Case CtrlWinClass.CtrlTypeENUM.CTRL_TIPO_LED
+                Case enumDisplayObjectType.TIPO_LED_DI_STATO
                     ' For a LED the third container depends on whether the window has any
                     ' commands.
                     If ItemControllers(finestra).numero_comandi <> 0 Then
@@ -171,11 +171,11 @@ Partial Public Class frmProperties
                     Else
                         ConfiguraContenitoriPropertyPage(True, True, False, True, False, False, False, True, False)
                     End If
-                Case CtrlWinClass.CtrlTypeENUM.CTRL_TIPO_POT
+                Case enumDisplayObjectType.TIPO_CONTROLLO
                     ConfiguraContenitoriPropertyPage(True, True, True, False, False, True, False, True, False)
-                Case CtrlWinClass.CtrlTypeENUM.CTRL_TIPO_GAUGE
+                Case enumDisplayObjectType.TIPO_GAUGE
                     ConfiguraContenitoriPropertyPage(True, True, False, False, True, False, False, True, False)
-                Case CtrlWinClass.CtrlTypeENUM.CTRL_TIPO_CALIBRAZIONE
+                Case enumDisplayObjectType.TIPO_CALIBRATION_VALUE
                     ConfiguraContenitoriPropertyPage(True, False, False, False, False, False, False, False, False)
             End Select
 
@@ -192,23 +192,23 @@ Partial Public Class frmProperties
             ' Properties are filled only after the containers have been configured for the same
             ' type.
             Select Case FormController.ActiveControl.tipo
-                Case CtrlWinClass.CtrlTypeENUM.CTRL_TIPO_TESTO
+                Case enumDisplayObjectType.TIPO_TESTO
                     Proprieta_CTRL_TIPO_TESTO(True)
                     CANVAS = True
-                Case CtrlWinClass.CtrlTypeENUM.CTRL_TIPO_MIS
+                Case enumDisplayObjectType.TIPO_MISURE
                     Proprieta_CTRL_TIPO_MIS()
-                Case CtrlWinClass.CtrlTypeENUM.CTRL_TIPO_MEM
+                Case enumDisplayObjectType.TIPO_INDIRIZZO_MEMORIA
                     Proprieta_CTRL_TIPO_MEM(True)
-                Case CtrlWinClass.CtrlTypeENUM.CTRL_TIPO_MEMDUMP
+                Case enumDisplayObjectType.TIPO_MEMORY_DUMP
                     Proprieta_CTRL_TIPO_MEMDUMP(True)
-                Case CtrlWinClass.CtrlTypeENUM.CTRL_TIPO_LED
+                Case enumDisplayObjectType.TIPO_LED_DI_STATO
                     Proprieta_CTRL_TIPO_LED()
-                Case CtrlWinClass.CtrlTypeENUM.CTRL_TIPO_GAUGE
+                Case enumDisplayObjectType.TIPO_GAUGE
                     Proprieta_CTRL_TIPO_GAUGE()
                     gauge_modify = True
-                Case CtrlWinClass.CtrlTypeENUM.CTRL_TIPO_POT
+                Case enumDisplayObjectType.TIPO_CONTROLLO
                     Proprieta_CTRL_TIPO_POT()
-                Case CtrlWinClass.CtrlTypeENUM.CTRL_TIPO_CALIBRAZIONE
+                Case enumDisplayObjectType.TIPO_CALIBRATION_VALUE
                     Proprieta_CTRL_TIPO_CALIBRAZIONE()
             End Select
 
@@ -284,9 +284,9 @@ Partial Public Class frmProperties
                         End If
                     End If
                     Select Case ctrl.tipo
-                        Case CtrlWinClass.CtrlTypeENUM.CTRL_TIPO_TESTO
+                        Case enumDisplayObjectType.TIPO_TESTO
                             CANVAS = True
-                        Case CtrlWinClass.CtrlTypeENUM.CTRL_TIPO_CALIBRAZIONE
+                        Case enumDisplayObjectType.TIPO_CALIBRATION_VALUE
                             calibration_modify = True
                     End Select
                     If tipoSelected = -1 Then
@@ -331,7 +331,7 @@ Partial Public Class frmProperties
 
                 ' This applies only when every selected control is a LED, since mixed types leave
                 ' tipoSelected at 0.
-                If tipoSelected = CtrlWinClass.CtrlTypeENUM.CTRL_TIPO_LED Then
+                If tipoSelected = enumDisplayObjectType.TIPO_LED_DI_STATO Then
                     If ItemControllers(finestra).numero_comandi = 0 Then
                         MagnetoTherm_flags_must_be_avaliable = False
                     End If
