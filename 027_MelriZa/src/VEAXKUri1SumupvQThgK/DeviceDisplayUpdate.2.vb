@@ -110,8 +110,8 @@ Namespace VEAXKUri1SumupvQThgK
             Else
                 ' The stored position is in scaled units. Dividing by the ratio gives a Double
                 ' that is rounded when assigned to Integer.
-                w = e.posx / xration
-                y = e.posy / yration
+                w = e.posx / AppContext.AppContext.ScaleX
+                y = e.posy / AppContext.AppContext.ScaleY
                 'se io sono ancorato devo andare su una posizione discreta
                 Dim w2 As Integer = CalibrationTools.SnapToNearestEightMultiple(w)
                 Dim y2 As Integer = CalibrationTools.SnapToNearestEightValue(y)
@@ -120,11 +120,11 @@ Namespace VEAXKUri1SumupvQThgK
                 ' same grid point.
                 If Not w = w2 Then
                     w = w2
-                    e.posx = w * xration
+                    e.posx = w * AppContext.AppContext.ScaleX
                 End If
                 If Not y = y2 Then
                     y = y2
-                    e.posy = y * yration
+                    e.posy = y * AppContext.AppContext.ScaleY
                 End If
             End If
 
@@ -183,10 +183,10 @@ Namespace VEAXKUri1SumupvQThgK
                                 End If
                             End If
                             SetOrientation(e, e.PotSliderOrientation)
-                            ' Text widths are stored scaled by xration, the same units used when
+                            ' Text widths are stored scaled by AppContext.AppContext.ScaleX, the same units used when
                             ' they are read back.
-                            e.LarghezzaTesto1 = lohSxz.MyPotTitle.Width * xration
-                            e.LarghezzaTestoV = lohSxz.MyPotValue.Width * xration
+                            e.LarghezzaTesto1 = lohSxz.MyPotTitle.Width * AppContext.AppContext.ScaleX
+                            e.LarghezzaTestoV = lohSxz.MyPotValue.Width * AppContext.AppContext.ScaleX
                             ' The cursor colors depend on PotSliderID: below 7 gold and orange,
                             ' otherwise light yellow and yellow.
                             If e.PotSliderID < 7 Then
@@ -223,7 +223,7 @@ Namespace VEAXKUri1SumupvQThgK
                                 ' A stored title width is used as is. The height always comes from
                                 ' the font.
                                 If e.LarghezzaTesto1 > 0 Then
-                                    WTitleWidth = CInt(e.LarghezzaTesto1 / xration) + 0
+                                    WTitleWidth = CInt(e.LarghezzaTesto1 / AppContext.AppContext.ScaleX) + 0
                                     MeasureText(e.Fonte, kkk1.MyTitle.Text, MeasuredWidth, FontHeight)
                                     WTitleHeight = FontHeight + 0
                                 Else
@@ -240,7 +240,7 @@ Namespace VEAXKUri1SumupvQThgK
                             Else
                                 kkk1.MyAuxiliaryTextText(e.CustomAuxiliaryText)
                                 If e.LarghezzaTesto2 > 0 Then
-                                    WAuxiliaryTextWidth = (e.LarghezzaTesto2 / xration) + 0
+                                    WAuxiliaryTextWidth = (e.LarghezzaTesto2 / AppContext.AppContext.ScaleX) + 0
                                     MeasureText(e.Fonte, (e.CustomAuxiliaryText), MeasuredWidth, FontHeight)
                                     WAuxiliaryTextHeight = FontHeight + 0
                                 Else
@@ -289,7 +289,7 @@ Namespace VEAXKUri1SumupvQThgK
                                 ' grows if the text is wider. Example: stored 40 and text 50 give
                                 ' 52. In every other kind the width follows the text plus 2.
                                 If e.LarghezzaTestoV > 0 And ResolveKind() = CalibrationTools.LoadStatus.Standard Then
-                                    WValueWidth = (e.LarghezzaTestoV / xration) + 2
+                                    WValueWidth = (e.LarghezzaTestoV / AppContext.AppContext.ScaleX) + 2
                                     MeasureText(e.Fonte, BuildDisplayText(e), MeasuredWidth, FontHeight)
                                     If MeasuredWidth > WValueWidth Then WValueWidth = MeasuredWidth + 2
                                     WValueHeight = FontHeight + 0
@@ -625,15 +625,15 @@ Namespace VEAXKUri1SumupvQThgK
                                     End If
                                 End If
 
-                                ' Widths are stored scaled by xration and divided by xration when
+                                ' Widths are stored scaled by AppContext.AppContext.ScaleX and divided by AppContext.AppContext.ScaleX when
                                 ' read back. This happens only in grid layout, so compact layout
                                 ' leaves the stored widths unchanged.
-                                e.LarghezzaTesto1 = (kkk1.MyTitle.Width - 0) * xration
-                                e.LarghezzaTesto2 = (kkk1.MyAuxiliaryText.Width - 0) * xration
+                                e.LarghezzaTesto1 = (kkk1.MyTitle.Width - 0) * AppContext.AppContext.ScaleX
+                                e.LarghezzaTesto2 = (kkk1.MyAuxiliaryText.Width - 0) * AppContext.AppContext.ScaleX
                                 ' The 2 pixels of padding added to the value width are taken off
                                 ' before storing. Without this, each new layout would grow the
                                 ' stored width by 2.
-                                e.LarghezzaTestoV = (kkk1.MyValue.Width - 2) * xration
+                                e.LarghezzaTestoV = (kkk1.MyValue.Width - 2) * AppContext.AppContext.ScaleX
 
                                 If kkk1.Anchor <> (AnchorStyles.Top Or AnchorStyles.Left) Then kkk1.Anchor = AnchorStyles.Top Or AnchorStyles.Left
                                 If kkk1.comando_image_index <> 255 Then kkk1.comando_image_index = 255
@@ -651,7 +651,7 @@ Namespace VEAXKUri1SumupvQThgK
                             kk33.MyTitle.Text = e.CustomTitle
                             kk33.MyTitle.TextAlign = HorizontalAlignment.Center
                             If e.LarghezzaTesto1 > 0 And ResolveKind() = CalibrationTools.LoadStatus.Standard Then
-                                kk33.MyTitle.Width = (e.LarghezzaTesto1 / xration)
+                                kk33.MyTitle.Width = (e.LarghezzaTesto1 / AppContext.AppContext.ScaleX)
                                 MeasureText(e.Fonte, e.CustomTitle, MeasuredWidth, FontHeight)
                                 kk33.MyTitle.Height = FontHeight + 0
                             Else
@@ -676,7 +676,7 @@ Namespace VEAXKUri1SumupvQThgK
                                 End If
                                 kk33.Anchor = AnchorStyles.Left Or AnchorStyles.Top
                             Else
-                                e.LarghezzaTesto1 = kk33.MyTitle.Width * xration
+                                e.LarghezzaTesto1 = kk33.MyTitle.Width * AppContext.AppContext.ScaleX
                                 kk33.Anchor = AnchorStyles.Left Or AnchorStyles.Top
                             End If
                             ' The description is cleared for this type on every layout.
@@ -698,7 +698,7 @@ Namespace VEAXKUri1SumupvQThgK
                                 kkkk1.MyLayout.RowStyles(0).Height = FontHeight + 0
                             Else
                                 ' Only grid layout records the title width back into e.
-                                e.LarghezzaTesto1 = CType(kkkk1.MyMemoryDumpTitle, Control).Width * xration
+                                e.LarghezzaTesto1 = CType(kkkk1.MyMemoryDumpTitle, Control).Width * AppContext.AppContext.ScaleX
                                 kkkk1.Anchor = AnchorStyles.Left Or AnchorStyles.Top
                             End If
                             e.CustomDescription = ""

@@ -82,8 +82,8 @@ Partial Friend Class DisplayController
 
         ' Rounds up so a partial last row is still shown. For example, 40 bytes give 40 \ 16 = 2,
         ' and since 32 < 40 a third row is added.
-        rowCount = ctrl.VarAddressAndSize.VarSource.CustomSize(VarAddressAndSize.AddressType.Memory) \ bytesPerRow
-        If rowCount * bytesPerRow < ctrl.VarAddressAndSize.VarSource.CustomSize(VarAddressAndSize.AddressType.Memory) Then
+        rowCount = ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) \ bytesPerRow
+        If rowCount * bytesPerRow < ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) Then
             rowCount += 1
         End If
 
@@ -92,25 +92,25 @@ Partial Friend Class DisplayController
 
         charsPerRow = bytesPerRow * 2 ' = x 2 perche gestisce ogni byte come una stringa doppia, tipo '5A'
 
-        If Not ctrl.CanCommunicate(CSU_PARAMETER_CLASSES.Memory) Or Not ctrl.Autorizzato Or ctrl.VarAddressAndSize.VarSource.CustomSize(VarAddressAndSize.AddressType.Memory) <= 0 Or ctrl.VarAddressAndSize.VarSource.Illeggibile Then
+        If Not ctrl.CanCommunicate(AppContext.AppContext.Devices(0)) Or Not ctrl.Autorizzato Or ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) <= 0 Or ctrl.VarAddressAndSize.VarSource.Illeggibile Then
             ' With no communication, no authorization, a size of zero or less, or an unreadable
             ' source, every hex digit is shown as "#", two per byte.
-            hexData = New String("#"c, ctrl.VarAddressAndSize.VarSource.CustomSize(VarAddressAndSize.AddressType.Memory) * 2)
+            hexData = New String("#"c, ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) * 2)
             ReportErrorReason(ctrl)
-            If Not Len(hexData) > ctrl.VarAddressAndSize.VarSource.CustomSize(VarAddressAndSize.AddressType.Memory) * 2 Then
-                hexData = Left(hexData & New String(" "c, ctrl.VarAddressAndSize.VarSource.CustomSize(VarAddressAndSize.AddressType.Memory) * 2), ctrl.VarAddressAndSize.VarSource.CustomSize(VarAddressAndSize.AddressType.Memory) * 2)
-            ElseIf Len(hexData) > ctrl.VarAddressAndSize.VarSource.CustomSize(VarAddressAndSize.AddressType.Memory) * 2 Then
-                hexData = hexData.Substring(0, ctrl.VarAddressAndSize.VarSource.CustomSize(VarAddressAndSize.AddressType.Memory) * 2)
+            If Not Len(hexData) > ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) * 2 Then
+                hexData = Left(hexData & New String(" "c, ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) * 2), ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) * 2)
+            ElseIf Len(hexData) > ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) * 2 Then
+                hexData = hexData.Substring(0, ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) * 2)
             End If
         Else
             ReportErrorReason(ctrl)
             hexData = ctrl.DatoHex_Interpretato
             If Len(hexData) = 0 Then
-                hexData = New String("#"c, ctrl.VarAddressAndSize.VarSource.CustomSize(VarAddressAndSize.AddressType.Memory) * 2)
-                If Not Len(hexData) > ctrl.VarAddressAndSize.VarSource.CustomSize(VarAddressAndSize.AddressType.Memory) * 2 Then
-                    hexData = Left(hexData & New String(" "c, ctrl.VarAddressAndSize.VarSource.CustomSize(VarAddressAndSize.AddressType.Memory) * 2), ctrl.VarAddressAndSize.VarSource.CustomSize(VarAddressAndSize.AddressType.Memory) * 2)
-                ElseIf Len(hexData) > ctrl.VarAddressAndSize.VarSource.CustomSize(VarAddressAndSize.AddressType.Memory) * 2 Then
-                    hexData = hexData.Substring(0, ctrl.VarAddressAndSize.VarSource.CustomSize(VarAddressAndSize.AddressType.Memory) * 2)
+                hexData = New String("#"c, ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) * 2)
+                If Not Len(hexData) > ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) * 2 Then
+                    hexData = Left(hexData & New String(" "c, ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) * 2), ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) * 2)
+                ElseIf Len(hexData) > ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) * 2 Then
+                    hexData = hexData.Substring(0, ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) * 2)
                 End If
             Else
                 'rimuovo il prefisso 0x che il DatoHex_Interpretato aggiunge:
@@ -122,8 +122,8 @@ Partial Friend Class DisplayController
             End If
             ' Data shorter than the configured size is padded with "?", so each missing byte shows
             ' as "??" and the rows keep their offsets.
-            If Len(hexData) < ctrl.VarAddressAndSize.VarSource.CustomSize(VarAddressAndSize.AddressType.Memory) * 2 Then
-                hexData = Left(hexData & New String("?"c, ctrl.VarAddressAndSize.VarSource.CustomSize(VarAddressAndSize.AddressType.Memory) * 2), ctrl.VarAddressAndSize.VarSource.CustomSize(VarAddressAndSize.AddressType.Memory) * 2)
+            If Len(hexData) < ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) * 2 Then
+                hexData = Left(hexData & New String("?"c, ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) * 2), ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) * 2)
             End If
         End If
 

@@ -105,7 +105,7 @@ Module KnobController
 
                 If My.Computer.Ports.SerialPortNames.Contains(stringaPorta) Then
 
-                    Dim RicercaComm As SerialPort = AppContext.AppContext.MainForm.GetKnobPort()
+                    Dim RicercaComm As SerialPort = AppContext.AppContext.MainForm.SerialPortPot
 
                     If IsEnabled Then
 
@@ -153,7 +153,7 @@ ErrorHandler:
             If ConnectionMode = 1 Then
                 DisconnectAllUsers()
             Else
-                Dim RicercaComm As SerialPort = AppContext.AppContext.MainForm.GetKnobPort()
+                Dim RicercaComm As SerialPort = AppContext.AppContext.MainForm.SerialPortPot
 
 
                 Try
@@ -729,10 +729,10 @@ ErrorHandler:
 
                         Try
 
-                            AppContext.AppContext.MainForm.GetKnobPort().Write("!")
+                            AppContext.AppContext.MainForm.SerialPortPot.Write("!")
                         Catch ex As Exception
                             SuperDebugPrint(ex.Message)
-                            If My.Computer.Ports.SerialPortNames.Contains(AppContext.AppContext.MainForm.GetKnobPort().PortName) = False Then
+                            If My.Computer.Ports.SerialPortNames.Contains(AppContext.AppContext.MainForm.SerialPortPot.PortName) = False Then
                                 IsCommunicating = False
                                 HandleKnobLinkState()
                                 MainWindow.MainWindowModule.SetPotCommandOff()
@@ -757,13 +757,13 @@ ErrorHandler:
 
                         Dim ritornook As Boolean = False
                         Try
-                            AppContext.AppContext.MainForm.GetKnobPort().Write("?")
+                            AppContext.AppContext.MainForm.SerialPortPot.Write("?")
                             ritornook = True
                         Catch ex As Exception
                             SuperDebugPrint(ex.Message)
                             ritornook = False
                             IsDataValid = False
-                            If My.Computer.Ports.SerialPortNames.Contains(AppContext.AppContext.MainForm.GetKnobPort().PortName) = False Then
+                            If My.Computer.Ports.SerialPortNames.Contains(AppContext.AppContext.MainForm.SerialPortPot.PortName) = False Then
                                 IsCommunicating = False
                                 HandleKnobLinkState()
                                 MainWindow.MainWindowModule.SetPotCommandOff()
@@ -786,7 +786,7 @@ ErrorHandler:
                             While My.Computer.Clock.TickCount - startClock < 100
 
                                 Try
-                                    bytesAvailable = AppContext.AppContext.MainForm.GetKnobPort().BytesToRead
+                                    bytesAvailable = AppContext.AppContext.MainForm.SerialPortPot.BytesToRead
                                     If lastCount <> bytesAvailable Then 'se ho ricevuto qualcosa  interrompo il ciclo
                                         startClock = My.Computer.Clock.TickCount
                                         lastCount = bytesAvailable
@@ -797,7 +797,7 @@ ErrorHandler:
                                     SuperDebugPrint(ex.Message)
                                     bytesAvailable = 0
                                     IsDataValid = False
-                                    If My.Computer.Ports.SerialPortNames.Contains(AppContext.AppContext.MainForm.GetKnobPort().PortName) = False Then
+                                    If My.Computer.Ports.SerialPortNames.Contains(AppContext.AppContext.MainForm.SerialPortPot.PortName) = False Then
                                         IsCommunicating = False
                                         HandleKnobLinkState()
                                         MainWindow.MainWindowModule.SetPotCommandOff()
@@ -822,13 +822,13 @@ ErrorHandler:
 
                                     Try
 
-                                        AppContext.AppContext.MainForm.GetKnobPort().Read(received, 0, receivedCount)
+                                        AppContext.AppContext.MainForm.SerialPortPot.Read(received, 0, receivedCount)
                                         readOk = True
                                     Catch ex As Exception
                                         SuperDebugPrint(ex.Message)
                                         readOk = False
                                         IsDataValid = False
-                                        If My.Computer.Ports.SerialPortNames.Contains(AppContext.AppContext.MainForm.GetKnobPort().PortName) = False Then
+                                        If My.Computer.Ports.SerialPortNames.Contains(AppContext.AppContext.MainForm.SerialPortPot.PortName) = False Then
                                             IsCommunicating = False
                                             HandleKnobLinkState()
                                             MainWindow.MainWindowModule.SetPotCommandOff()
@@ -844,11 +844,11 @@ ErrorHandler:
 
                                     Try
 
-                                        AppContext.AppContext.MainForm.GetKnobPort().Read(buffer, 0, receivedCount)
+                                        AppContext.AppContext.MainForm.SerialPortPot.Read(buffer, 0, receivedCount)
                                     Catch ex As Exception
                                         SuperDebugPrint(ex.Message)
                                         IsDataValid = False
-                                        If My.Computer.Ports.SerialPortNames.Contains(AppContext.AppContext.MainForm.GetKnobPort().PortName) = False Then
+                                        If My.Computer.Ports.SerialPortNames.Contains(AppContext.AppContext.MainForm.SerialPortPot.PortName) = False Then
                                             IsCommunicating = False
                                             HandleKnobLinkState()
                                             MainWindow.MainWindowModule.SetPotCommandOff()
@@ -1166,8 +1166,8 @@ ErrorHandler:
 
         End If
 
-        If AppContext.AppContext.MainForm.GetKnobPort().PortName <> "COM" & Trim(Str(MelriZaCommonModule.ComPort + 1)) Then
-            AppContext.AppContext.MainForm.GetKnobPort().PortName = "COM" & Trim(Str(MelriZaCommonModule.ComPort + 1))
+        If AppContext.AppContext.MainForm.SerialPortPot.PortName <> "COM" & Trim(Str(MelriZaCommonModule.ComPort + 1)) Then
+            AppContext.AppContext.MainForm.SerialPortPot.PortName = "COM" & Trim(Str(MelriZaCommonModule.ComPort + 1))
         End If
 
     End Sub
@@ -1301,7 +1301,7 @@ ErrorHandler:
                     System.Array.ConstrainedCopy(RisposTx, 0, Send, 1, RisposTx.Length)
                     ReDim Preserve Send(RisposTx.Length)
 
-                    Dim InnerRicercaComm As SerialPort = AppContext.AppContext.MainForm.GetKnobPort()
+                    Dim InnerRicercaComm As SerialPort = AppContext.AppContext.MainForm.SerialPortPot
                     InnerRicercaComm.Write(Send, 0, Send.Length)
 
                     Dim startClock As Long = My.Computer.Clock.TickCount
