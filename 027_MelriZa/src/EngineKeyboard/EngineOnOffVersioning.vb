@@ -97,7 +97,7 @@ Module EngineOnOffVersioning
         Call AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(CalibrationTools.CalibrationSourceGuid, mDbMisName, mBaseForm, mCompleteForm)
         myStat.DbMis_set(mDbMisName, mBaseForm, mCompleteForm)
         ' Stops here when the configured address text could not be turned into a usable address.
-        If myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(MelriZaCommonModule.IsGridVisible).IsOK = False Then
+        If myStat.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).IsOK = False Then
             ReadEngineStatus = 0
             ReadError = True
             Exit Function
@@ -105,7 +105,7 @@ Module EngineOnOffVersioning
 
         ReadSingleVar = False
         Dim xData(-1) As Byte
-        ErrCom = AppContext.AppContext.Devices(0).ECTCommObj.SCO_ReadDataCAN(MelriZaCommonModule.IsGridVisible, CalibrationTools.CalibrationSourceName, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(MelriZaCommonModule.IsGridVisible), LsbMsbType, Valore, xData)
+        ErrCom = AppContext.AppContext.Devices(0).ECTCommObj.SCO_ReadDataCAN(MelriZaCommonModule.IsGridVisible, CalibrationTools.CalibrationSourceName, myStat.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), myStat.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible), LsbMsbType, Valore, xData)
         ' And binds tighter than Or, so this fails when the CAN read reports failure or the value
         ' is anything other than 0 or 1. A read that succeeds with, say, 2 still counts as an
         ' error and returns 0.
@@ -206,7 +206,7 @@ Module EngineOnOffVersioning
                                     Case 1
 
                                         ScratchPadB = 19
-                                        Call AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), ScratchPadB, myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(mDbMisBasePuro).LSBMSB)
+                                        Call AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), ScratchPadB, myStat.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(mDbMisBasePuro).LSBMSB)
                                         ' The reply is read 100 ms after the write.
                                         CalneZa.TimeModule.msPause(100)
                                         tmrScaduto = False
@@ -214,7 +214,7 @@ Module EngineOnOffVersioning
                                         ' The reply value overwrites Attiva. Select Case evaluated
                                         ' Attiva once on entry, so this does not change the branch
                                         ' taken.
-                                        OnOffState = AppContext.AppContext.Devices(0).ECTCommObj.SCO_ReadDataCAN(MelriZaCommonModule.IsGridVisible, mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(MelriZaCommonModule.IsGridVisible), LenNVNrx, Attiva, xData)
+                                        OnOffState = AppContext.AppContext.Devices(0).ECTCommObj.SCO_ReadDataCAN(MelriZaCommonModule.IsGridVisible, mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), myStat.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible), LenNVNrx, Attiva, xData)
 
                                         ' The reply is compared with the command code plus &H80.
                                         ' For code 19 that is 19 + 128 = 147.
@@ -226,15 +226,15 @@ Module EngineOnOffVersioning
                                         ' The register is written back to 0 after every command,
                                         ' whatever the reply byte held.
                                         ScratchPadB = 0
-                                        Call AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), ScratchPadB, myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(mDbMisBasePuro).LSBMSB)
+                                        Call AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), ScratchPadB, myStat.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(mDbMisBasePuro).LSBMSB)
 
                                     Case 0
 
                                         ScratchPadB = 18
-                                        Call AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), ScratchPadB, myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(mDbMisBasePuro).LSBMSB)
+                                        Call AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), ScratchPadB, myStat.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(mDbMisBasePuro).LSBMSB)
                                         CalneZa.TimeModule.msPause(100)
                                         Dim xData(-1) As Byte
-                                        OnOffState = AppContext.AppContext.Devices(0).ECTCommObj.SCO_ReadDataCAN(MelriZaCommonModule.IsGridVisible, mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(MelriZaCommonModule.IsGridVisible), LenNVNrx, Attiva, xData)
+                                        OnOffState = AppContext.AppContext.Devices(0).ECTCommObj.SCO_ReadDataCAN(MelriZaCommonModule.IsGridVisible, mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), myStat.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible), LenNVNrx, Attiva, xData)
 
                                         If xData(2) = ScratchPadB + &H80 Then
                                             'OK
@@ -242,7 +242,7 @@ Module EngineOnOffVersioning
                                         End If
 
                                         ScratchPadB = 0
-                                        Call AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.get_FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), ScratchPadB, myStat.VarAddressAndSize.VarSource.get_VariableDesignedSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(mDbMisBasePuro).LSBMSB)
+                                        Call AppContext.AppContext.Devices(0).ECTCommObj.WriteCAN_numero_versioni(mDbMisBasePuro, myStat.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue(), ScratchPadB, myStat.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible), AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(mDbMisBasePuro).LSBMSB)
 
                                 End Select
 

@@ -69,8 +69,8 @@ Partial Public Class frmLog
                 ' value. For example, a result of 250 makes 0.25 the lowest accepted value, and an
                 ' empty or non-numeric box (Val gives 0) is raised to it. The upper limit is
                 ' 60000.
-                If x < (ApplicationRuntime.PollingModule.GetMinimumSampleTime() / 1000.0) Then
-                    x = ApplicationRuntime.PollingModule.GetMinimumSampleTime() / 1000.0
+                If x < (MainWindow.MainWindowModule.UpdateIntervalMs / 1000.0) Then
+                    x = MainWindow.MainWindowModule.UpdateIntervalMs / 1000.0
                     ' The limit is written back with "." as separator because Val reads only "."
                     ' as the decimal point, so the saved text parses back to the same number.
                     LogAlternativeTime.Text = NUM_to_STRINGA_decimali_significativi(x, 3, ".")
@@ -131,8 +131,8 @@ Partial Public Class frmLog
 
                 ' This is the same clamping as in the GENERAL branch; only the settings section
                 ' "BackGroundLog" differs.
-                If y < (ApplicationRuntime.PollingModule.GetMinimumSampleTime() / 1000.0) Then
-                    y = ApplicationRuntime.PollingModule.GetMinimumSampleTime() / 1000.0
+                If y < (MainWindow.MainWindowModule.UpdateIntervalMs / 1000.0) Then
+                    y = MainWindow.MainWindowModule.UpdateIntervalMs / 1000.0
                     LogAlternativeTime.Text = NUM_to_STRINGA_decimali_significativi(y, 3, ".")
                 Else
                     If y > 60000 Then
@@ -201,8 +201,8 @@ Partial Public Class frmLog
 
         ' The main sample time uses the same lower and upper bounds as the alternative time and is
         ' saved for all three modes.
-        If x1 < (ApplicationRuntime.PollingModule.GetMinimumSampleTime() / 1000.0) Then
-            x1 = ApplicationRuntime.PollingModule.GetMinimumSampleTime() / 1000.0
+        If x1 < (MainWindow.MainWindowModule.UpdateIntervalMs / 1000.0) Then
+            x1 = MainWindow.MainWindowModule.UpdateIntervalMs / 1000.0
             LogTime.Text = NUM_to_STRINGA_decimali_significativi(x1, 3, ".")
         Else
             If x1 > 60000 Then

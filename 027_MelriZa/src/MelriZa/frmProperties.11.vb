@@ -23,13 +23,13 @@ Partial Public Class frmProperties
     Private iCol As Byte
 
     Public Sub Proprieta_CTRL_TIPO_MIS()
-        _mainGrid.Rows(0).Cells(iCol).Value = Path.GetFileNameWithoutExtension(FormController.ActiveControl.DbMisBase)
+        _mainGrid.Rows(0).Cells(iCol).Value = Path.GetFileNameWithoutExtension(FormController.ActiveControl.DbMisBase_get())
         _mainGrid.Rows(0).Visible = True
         Dim lista As String = ""
         ' The static table index is appended in brackets only for variables that are not
         ' ElfOriented. Str puts a leading space before positive numbers and Trim removes it, so
         ' name "A" with index 5 shows "A [5]".
-        If PuntatoreGeneraleALProgetto(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro).ElfOriented = False Then lista = " [" & Trim(Str(FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex)) & "]"
+        If PuntatoreGeneraleALProgetto(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented = False Then lista = " [" & Trim(Str(FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex)) & "]"
         _mainGrid.Rows(1).Cells(iCol).Value = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName & lista
         ' The Tag always keeps the bare factory name, without the bracketed index added to the
         ' displayed value.

@@ -70,7 +70,7 @@ Partial Public Class frmProperties
     Sub Proprieta_CTRL_TIPO_CALIBRAZIONE()
         'DB Misura
         _mainGrid.Rows(0).Cells(_valueColumnIndex).Value = _
-        IO.Path.GetFileNameWithoutExtension(FormController.ActiveControl.DbMisBase)
+        IO.Path.GetFileNameWithoutExtension(FormController.ActiveControl.DbMisBase_get())
         _mainGrid.Rows(0).Visible = True
         'Variabile associata al controllo ID
         Dim StringaCon_The_Static_Table_Number_Of_Variable As String = ""
@@ -78,7 +78,7 @@ Partial Public Class frmProperties
         ' positive numbers with a leading space, which Trim removes, so index 12 gives " [12]" and
         ' the cell reads "FactoryName [12]".
         If Global.AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR _
-        (FormController.ActiveControl.DbMisBasePuro).ElfOriented = False Then
+        (FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented = False Then
             StringaCon_The_Static_Table_Number_Of_Variable = " [" & _
             Trim(Str(FormController.ActiveControl.VarAddressAndSize. _
                                     VarSource.StaticTableIndex)) & "]"
@@ -107,7 +107,7 @@ Partial Public Class frmProperties
             ' The file name is shown without folder or extension, so "data\Line1.mdb" appears as
             ' "Line1".
             _mainGrid.Rows(0).Cells(_valueColumnIndex).Value = _
-            IO.Path.GetFileNameWithoutExtension(Locale.DbMisBase)
+            IO.Path.GetFileNameWithoutExtension(Locale.DbMisBase_get())
         Catch ex As Exception
             CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
         End Try

@@ -17,7 +17,7 @@ Partial Public Class frmProperties
         Try
             ' Only the file name without its extension is shown, so "plant.mdb" appears as
             ' "plant".
-            _mainGrid.Rows(0).Cells(_valueColumn).Value = Path.GetFileNameWithoutExtension(FormController.ActiveControl.DbMisBase)
+            _mainGrid.Rows(0).Cells(_valueColumn).Value = Path.GetFileNameWithoutExtension(FormController.ActiveControl.DbMisBase_get())
         Catch ex As System.Exception
             SuperDebugPrint(ex.Message)
         End Try

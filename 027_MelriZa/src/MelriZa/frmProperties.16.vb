@@ -30,14 +30,14 @@ Partial Public Class frmProperties
 
             ' PAGINA GENERAL
             ' ---------------------------------------
-            _mainGrid.Rows(0).Cells(VarsColumn).Value = Path.GetFileNameWithoutExtension(.DbMisBase)
+            _mainGrid.Rows(0).Cells(VarsColumn).Value = Path.GetFileNameWithoutExtension(.DbMisBase_get())
             _mainGrid.Rows(0).Visible = True
 
             Dim staticIndexText As String = ""
             ' The static table index is appended only when the variable is not ElfOriented. Str
             ' adds a leading space for positive numbers, which Trim removes. For example, index 3
             ' gives " [3]".
-            If Not AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(.DbMisBasePuro).ElfOriented Then staticIndexText = " [" & Trim(Str(.VarAddressAndSize.VarSource.StaticTableIndex)) & "]"
+            If Not AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(.DbMisBasePuro_get()).ElfOriented Then staticIndexText = " [" & Trim(Str(.VarAddressAndSize.VarSource.StaticTableIndex)) & "]"
             _mainGrid.Rows(1).Cells(VarsColumn).Value = .VarAddressAndSize.VarSource.FactoryName & staticIndexText
             ' The Tag keeps the bare factory name, so readers of the Tag never see the index
             ' suffix.

@@ -401,15 +401,15 @@ Partial Public Class frmProperties
                                     ' The Tag of row 1 holds the Font object itself, while the
                                     ' Value holds its text form, which is updated only when the
                                     ' user confirms.
-                                    GetFontDialog().Font = _appearanceGrid.Rows(1).Cells(_valueColumn).Tag
-                                    GetFontDialog().FontMustExist = True
+                                    MyFontDialog.Font = _appearanceGrid.Rows(1).Cells(_valueColumn).Tag
+                                    MyFontDialog.FontMustExist = True
 
                                     Dim myfroz As Boolean = AppContext.AppContext.Frozen
                                     AppContext.AppContext.Frozen = True
-                                    If GetFontDialog().ShowDialog(Me) = DialogResult.OK Then
+                                    If MyFontDialog.ShowDialog(Me) = DialogResult.OK Then
                                         FormController.ColumnVisibility(1) = False
-                                        _appearanceGrid.Rows(1).Cells(_valueColumn).Tag = GetFontDialog().Font
-                                        _appearanceGrid.Rows(1).Cells(_valueColumn).Value = FontModule.StringaFonte(GetFontDialog().Font)
+                                        _appearanceGrid.Rows(1).Cells(_valueColumn).Tag = MyFontDialog.Font
+                                        _appearanceGrid.Rows(1).Cells(_valueColumn).Value = FontModule.StringaFonte(MyFontDialog.Font)
                                         Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
                                     End If
                                     AppContext.AppContext.Frozen = myfroz
@@ -421,15 +421,15 @@ Partial Public Class frmProperties
                                         ' The dialog opens on the colour currently shown in the
                                         ' cell. The cell back colour is the stored value that the
                                         ' control is updated from.
-                                        GetColorDialog().Color = _appearanceGrid.Rows(3).Cells(_valueColumn).Style.BackColor
-                                        GetColorDialog().SolidColorOnly = True
+                                        MyColorDialog.Color = _appearanceGrid.Rows(3).Cells(_valueColumn).Style.BackColor
+                                        MyColorDialog.SolidColorOnly = True
 
                                         Dim myfroz As Boolean = AppContext.AppContext.Frozen
                                         AppContext.AppContext.Frozen = True
 
-                                        If GetColorDialog().ShowDialog(Me) = DialogResult.OK Then
+                                        If MyColorDialog.ShowDialog(Me) = DialogResult.OK Then
                                             FormController.ColumnVisibility(3) = False
-                                            _appearanceGrid.Rows(3).Cells(_valueColumn).Style.BackColor = GetColorDialog().Color
+                                            _appearanceGrid.Rows(3).Cells(_valueColumn).Style.BackColor = MyColorDialog.Color
                                             Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
                                         End If
 
@@ -439,15 +439,15 @@ Partial Public Class frmProperties
 
                                 Case 5
                                     If Not FormController.ActiveControl.AlignToDB Then
-                                        GetColorDialog().Color = _appearanceGrid.Rows(5).Cells(_valueColumn).Style.BackColor
-                                        GetColorDialog().SolidColorOnly = True
+                                        MyColorDialog.Color = _appearanceGrid.Rows(5).Cells(_valueColumn).Style.BackColor
+                                        MyColorDialog.SolidColorOnly = True
 
                                         Dim myfroz As Boolean = AppContext.AppContext.Frozen
                                         AppContext.AppContext.Frozen = True
 
-                                        If GetColorDialog().ShowDialog(Me) = DialogResult.OK Then
+                                        If MyColorDialog.ShowDialog(Me) = DialogResult.OK Then
                                             FormController.ColumnVisibility(5) = False
-                                            _appearanceGrid.Rows(5).Cells(_valueColumn).Style.BackColor = GetColorDialog().Color
+                                            _appearanceGrid.Rows(5).Cells(_valueColumn).Style.BackColor = MyColorDialog.Color
                                             Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
                                         End If
                                         AppContext.AppContext.Frozen = myfroz
@@ -456,14 +456,14 @@ Partial Public Class frmProperties
 
                                 Case 7
                                     If Not FormController.ActiveControl.AlignToDB Then
-                                        GetColorDialog().Color = _appearanceGrid.Rows(7).Cells(_valueColumn).Style.BackColor
-                                        GetColorDialog().SolidColorOnly = True
+                                        MyColorDialog.Color = _appearanceGrid.Rows(7).Cells(_valueColumn).Style.BackColor
+                                        MyColorDialog.SolidColorOnly = True
 
                                         Dim myfroz As Boolean = AppContext.AppContext.Frozen
                                         AppContext.AppContext.Frozen = True
-                                        If GetColorDialog().ShowDialog(Me) = DialogResult.OK Then
+                                        If MyColorDialog.ShowDialog(Me) = DialogResult.OK Then
                                             FormController.ColumnVisibility(7) = False
-                                            _appearanceGrid.Rows(7).Cells(_valueColumn).Style.BackColor = GetColorDialog().Color
+                                            _appearanceGrid.Rows(7).Cells(_valueColumn).Style.BackColor = MyColorDialog.Color
                                             Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
                                         End If
                                         AppContext.AppContext.Frozen = myfroz
@@ -471,14 +471,14 @@ Partial Public Class frmProperties
 
                                 Case 9
                                     If Not FormController.ActiveControl.AlignToDB Then
-                                        GetColorDialog().Color = _appearanceGrid.Rows(9).Cells(_valueColumn).Style.BackColor
-                                        GetColorDialog().SolidColorOnly = True
+                                        MyColorDialog.Color = _appearanceGrid.Rows(9).Cells(_valueColumn).Style.BackColor
+                                        MyColorDialog.SolidColorOnly = True
 
                                         Dim myfroz As Boolean = AppContext.AppContext.Frozen
                                         AppContext.AppContext.Frozen = True
-                                        If GetColorDialog().ShowDialog(Me) = DialogResult.OK Then
+                                        If MyColorDialog.ShowDialog(Me) = DialogResult.OK Then
                                             FormController.ColumnVisibility(9) = False
-                                            _appearanceGrid.Rows(9).Cells(_valueColumn).Style.BackColor = GetColorDialog().Color
+                                            _appearanceGrid.Rows(9).Cells(_valueColumn).Style.BackColor = MyColorDialog.Color
                                             Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
                                         End If
                                         AppContext.AppContext.Frozen = myfroz

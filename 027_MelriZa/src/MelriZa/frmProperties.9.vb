@@ -76,7 +76,7 @@ Partial Public Class frmProperties
                         Dim MinBit_number As Integer
                         ' Bintoing_X needs the variable's byte count, so it is resolved before any
                         ' binary value is converted.
-                        MinBit_number = AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(FormController.ActiveControl, AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro).ElfOriented)
+                        MinBit_number = AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(FormController.ActiveControl, AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented)
                         FormController.ActiveControl.CustomDatoDefaultInBinario_positivo = FormController.ActiveControl.DtbDatoDefaultInBinario_positivo
                         ' This relies on CustomScaling and CustomConversionANDType being set from
                         ' the database above, so this block must stay after those assignments.
@@ -138,7 +138,7 @@ Partial Public Class frmProperties
         DataGridViewPot.Rows(4).Cells(ColumnDB).Value = NUM_to_STRINGA_decimali_significativi(Locale.DtbLimMaximum_ING_scaled, 10, ".")
 
         Dim MinBit_number As Integer
-        MinBit_number = AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(Locale, AppContext.Devices(0).ECTCommObj.DevIDVAR(Locale.DbMisBasePuro).ElfOriented)
+        MinBit_number = AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(Locale, AppContext.Devices(0).ECTCommObj.DevIDVAR(Locale.DbMisBasePuro_get()).ElfOriented)
 
         Locale.PotMinStrutturale_ING_scaled = 0
 
@@ -224,7 +224,7 @@ Partial Public Class frmProperties
         ' comparison below.
         CtrlAppoggio = FormController.ActiveControl.Clone
         ' The new address is derived from the type text in row 3.
-        CtrlAppoggio.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.Devices(0).ECTCommObj, CtrlAppoggio.DbMisBasePuro, MelriZaCommonModule.IsGridVisible, MyTipo, 0)
+        CtrlAppoggio.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.Devices(0).ECTCommObj, CtrlAppoggio.DbMisBasePuro_get(), MelriZaCommonModule.IsGridVisible, MyTipo, 0)
         If CtrlAppoggio.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue <> FormController.ActiveControl.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue Then
             If CtrlAppoggio.VarAddressAndSize.VarSource.Type <> ECTConst.AddressType.CONSTADD Then
                 Nbytecustom = CtrlAppoggio.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible)
@@ -252,7 +252,7 @@ Partial Public Class frmProperties
             _hasChanges = True
         End If
         ' scrive sempre il valore che vede qualunque siano le variazioni
-        If Not AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro).ElfOriented Or CtrlAppoggio.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.STATICADD Then
+        If Not AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Or CtrlAppoggio.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.STATICADD Then
             ' The title shows the address in hex, so 4096 becomes "0x1000". A static address also
             ' gets its table index appended as "(*n)".
             FormController.ActiveControl.CustomTitle = "0x" & Hex(CtrlAppoggio.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue)

@@ -16,7 +16,7 @@ Namespace VEAXKUri1SumupvQThgK
         Public Sub ResetDevices(b As String, Optional e As Boolean = False)
             Dim i As Boolean = False
             For Each obj As CtrlWinClass In MelriZaCommonModule.ControlCache(ScreenIndex).Values
-                If (b = "" Or b = obj.DbMisBasePuro) Then ResetDevice(obj, e, i)
+                If (b = "" Or b = obj.DbMisBasePuro_get()) Then ResetDevice(obj, e, i)
             Next
 
             ' i starts False. Pending items are cleared and the selection refreshed only if it is

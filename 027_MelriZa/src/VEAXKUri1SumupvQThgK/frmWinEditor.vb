@@ -138,8 +138,8 @@ Partial Friend Class DisplayController
         Select Case MyctrlWin.CustomConversionANDType
             Case 512, 768, 1280
                 'interrogo il flag ElfOriented per vedere se visualizzare o meno lo slider
-                If MyctrlWin.DbMisBasePuro <> "" Then
-                    Dim NFV As Integer = AppContext.AllDevices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(MyctrlWin, AppContext.AllDevices(0).ECTCommObj.DevIDVAR.Item(MyctrlWin.DbMisBasePuro).ElfOriented)
+                If MyctrlWin.DbMisBasePuro_get() <> "" Then
+                    Dim NFV As Integer = AppContext.AllDevices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(MyctrlWin, AppContext.AllDevices(0).ECTCommObj.DevIDVAR.Item(MyctrlWin.DbMisBasePuro_get()).ElfOriented)
                     Select Case NFV
                         Case 1, 2, 4, 8
                             'visualizzo lo slider, pulsanti e possibilita poteziometro
