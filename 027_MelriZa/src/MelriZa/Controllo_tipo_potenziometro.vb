@@ -14,8 +14,8 @@ Public Class Controllo_tipo_potenziometro
     Public CtrlWinKey As String
     Public ReadOnly MyLayout As New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 2, .RowCount = 1}
     Public ReadOnly MyCursorLayout As New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 1, .RowCount = 3}
-    Public ReadOnly MyPotTitle As New Label With {.Dock = DockStyle.Fill, .TextAlign = ContentAlignment.MiddleCenter}
-    Public ReadOnly MyPotValue As New Label With {.Dock = DockStyle.Fill, .TextAlign = ContentAlignment.MiddleCenter}
+    Public ReadOnly MyPotTitle As New DevComponents.DotNetBar.LabelX With {.Dock = DockStyle.Fill, .TextAlign = ContentAlignment.MiddleCenter}
+    Public ReadOnly MyPotValue As New TextBox With {.Dock = DockStyle.Fill, .TextAlign = HorizontalAlignment.Center, .ReadOnly = True}
     Public ReadOnly MyCursor As New GaugeControl With {.Dock = DockStyle.Fill}
     Public ReadOnly MySideGrid As New CalneZa.DBDataGridView With {.Dock = DockStyle.Fill, .AllowUserToAddRows = False, .Visible = False}
 

@@ -22,7 +22,7 @@ Partial Public Class frmProperties
 
         ' With more than one control selected there is no single address to recompute, so nothing
         ' is changed.
-        If ItemControllers(CalibrationTools.GetActiveWindowIndex()).Selezionati > 1 Then Exit Sub
+        If ItemControllers(CalibrationTools.GetActiveWindowIndex()).CountSelected() > 1 Then Exit Sub
         Select Case FormController.ActiveControl.tipo
             Case enumDisplayObjectType.TIPO_INDIRIZZO_MEMORIA, enumDisplayObjectType.TIPO_MEMORY_DUMP
 
@@ -151,7 +151,7 @@ Partial Public Class frmProperties
         Dim gauge_modify = False
         ' Exactly one selected control gets pages for its own type; more than one takes the merged
         ' path below; zero does nothing.
-        If ItemControllers(finestra).Selezionati = 1 Then
+        If ItemControllers(finestra).CountSelected() = 1 Then
             Select Case FormController.ActiveControl.tipo
                 Case enumDisplayObjectType.TIPO_TESTO
                     ConfiguraContenitoriPropertyPage(True, False, True, False, False, False, False, False, False)
@@ -212,7 +212,7 @@ Partial Public Class frmProperties
                     Proprieta_CTRL_TIPO_CALIBRAZIONE()
             End Select
 
-        ElseIf ItemControllers(finestra).Selezionati > 1 Then
+        ElseIf ItemControllers(finestra).CountSelected() > 1 Then
             ' -1 means no selected control seen yet, and 0 marks a selection of mixed types.
             Dim tipoSelected As Integer = -1 'inizializza
             Dim CtrlControllati As Short = 0

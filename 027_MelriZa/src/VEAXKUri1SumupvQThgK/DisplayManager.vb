@@ -67,14 +67,14 @@ Partial Friend Class DisplayController
                         .MyValueText = "0.0"
                     End If
                     AddHandler .DoubleClick, AddressOf Me.HandlePotentiometerClick
-                    AddHandler .MyLayout.DoubleClick, AddressOf Me.OnPotLayoutDoubleClick
+                    AddHandler .MyLayout.DoubleClick, AddressOf Me.EditorIndicator_Click
                     AddHandler .MySideGrid.DoubleClick, AddressOf Me.ForwardGridClick
-                    AddHandler .MyCursorLayout.DoubleClick, AddressOf Me.OnCursorLayoutDoubleClick
+                    AddHandler .MyCursorLayout.DoubleClick, AddressOf Me.TableLayoutPanel_MClick
                     AddHandler .MyPotTitle.DoubleClick, AddressOf Me.ForwardLabelClick
                     AddHandler .MyPotValue.DoubleClick, AddressOf Me.ForwardTextBoxClick
                     AddHandler .MyCursor.DoubleClick, AddressOf Me.ForwardGaugeClick
                     AddHandler .MouseDown, AddressOf Me.HandlePotentiometerMouseDown
-                    AddHandler .MyLayout.MouseDown, AddressOf Me.OnPotLayoutMouseDown
+                    AddHandler .MyLayout.MouseDown, AddressOf Me.EditorIndicator_MouseDown
                     AddHandler .MySideGrid.MouseDown, AddressOf Me.ForwardGridMouseDown
                     AddHandler .MyCursorLayout.MouseDown, AddressOf Me.ForwardPanelMouseDown
                     AddHandler .MyPotTitle.MouseDown, AddressOf Me.ForwardLabelMouseDown
@@ -116,7 +116,7 @@ Partial Friend Class DisplayController
 
                     AddHandler .MouseDown, AddressOf Me.HandleGaugeMouseDownFromChild
                     AddHandler .MyGauge_MouseDown_Event, AddressOf Me.OnGaugeMouseDownEvent
-                    AddHandler .DoubleClick, AddressOf Me.OnGaugeDoubleClick
+                    AddHandler .DoubleClick, AddressOf Me.GaugeMtype_Click
                     AddHandler .MyGauge_DoubleClick_Event, AddressOf Me.ForwardGaugeClickToHandler
 
                     ControlsByKey.Add(gaugeControl, b.MyKeyInCollection)

@@ -397,6 +397,11 @@ Partial Friend Class DisplayController
     End Sub
     '----------------------------------------------------------------------------------------------------------
 
+    Sub OnGaugeMouseDownEvent(sender As Object, e As MouseEventArgs)
+        ' The gauge inside a Controllo_tipo_Gauge: its parent is the control.
+        Call HandleGaugeMouseDownFromChild(CType(sender, GaugeControl).Parent, e)
+    End Sub
+
     Sub ForwardGaugeClickToHandler(sender As Object, e As EventArgs)
         Call GaugeMtype_Click(CType(sender, GaugeControl).Parent, e)
     End Sub
