@@ -5,8 +5,8 @@ Imports MelriZa
 Imports W7kHE9rWcbWLx9JQ3mTM
 Imports AppContext
 
-Namespace DeviceDisplayUpdate
-Partial Friend Class DisplayManager
+Namespace VEAXKUri1SumupvQThgK
+Partial Friend Class DisplayController
     ''' <summary>
     ''' Index into FormStates used for the column checks and the dataset lookups.
     ''' </summary>
@@ -42,7 +42,7 @@ Partial Friend Class DisplayManager
 
         ' nel caso sia misto esterno/interno in database metto condizione canceilabile se trovo corrispondenza
         Dim ControlloFiltroELF As Boolean
-        ControlloFiltroELF = ECTDevices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented
+        ControlloFiltroELF = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented
         ' And binds tighter than Or here, so the test reads as (ELF-oriented and factory-name
         ' address) or (not ELF-oriented and static-table address). Any other pairing, such as a
         ' fixed absolute address, skips the lookup and leaves the condition at 0.
@@ -99,7 +99,7 @@ Partial Friend Class DisplayManager
                     ' before FindRows runs.
                     FILTROROWV.Sort = "FactoryName"
                     L = FILTROROWV.FindRows(New Object() {ctrl.VarAddressAndSize.VarSource.FactoryName})
-                    RiduciRigheInBaseACase2(L, "FactoryName", ctrl.VarAddressAndSize.VarSource.FactoryName, ECTDevices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented)
+                    RiduciRigheInBaseACase2(L, "FactoryName", ctrl.VarAddressAndSize.VarSource.FactoryName, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented)
                 Else
                     FILTROVIEWV = "TabAdr = " & Str(ctrl.VarAddressAndSize.VarSource.StaticTableIndex)
                     '
@@ -167,7 +167,7 @@ Partial Friend Class DisplayManager
                     ctrl.DtbNByte = L(0).Item("NByte")
 
                     ' For ELF-oriented devices the designed size comes from the row's NByte.
-                    If ECTDevices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then ctrl.VarAddressAndSize.VarSource.VariableDesignedSize(IsGridVisible) = ctrl.DtbNByte
+                    If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then ctrl.VarAddressAndSize.VarSource.VariableDesignedSize(IsGridVisible) = ctrl.DtbNByte
 
                     ' se sono in DB esterno, ConvType è messo a BIN (indipendentemente da quanto indicato in DB) e il valore default deve essere convertito con questa
                     ' conversione altrimenti durante la scrittura spedisco il valore sbagliato
@@ -181,7 +181,7 @@ Partial Friend Class DisplayManager
                     Select Case ctrl.tipo
                         Case 11, 13
                         Case 6   ' POTENZIOMETRO
-                            If ECTDevices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then ctrl.VarAddressAndSize.VarSource.CustomSize(IsGridVisible) = ctrl.DtbNByte
+                            If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then ctrl.VarAddressAndSize.VarSource.CustomSize(IsGridVisible) = ctrl.DtbNByte
 
                             ' Potentiometers also compare the default value and the
                             ' write-default-if-disabled flag. The unit text is compared trimmed
@@ -196,7 +196,7 @@ Partial Friend Class DisplayManager
                                 ctrl.CondizioneRispettoADatabase = 1
                             End If
                         Case Else
-                            If ECTDevices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then ctrl.VarAddressAndSize.VarSource.CustomSize(IsGridVisible) = ctrl.DtbNByte
+                            If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then ctrl.VarAddressAndSize.VarSource.CustomSize(IsGridVisible) = ctrl.DtbNByte
                             ' Other controls compare only scaling, unit text and signedness.
                             ' Differences in default or format do not flag them.
                             If Not (ctrl.DtbScaling.IsEqual(ctrl.CustomScaling)) Or _
@@ -253,7 +253,7 @@ Partial Friend Class DisplayManager
 
                     ctrl.DtbChannelIndex = L(0).Item("TabAdr")
                     ctrl.DtbNByte = L(0).Item("NByte")
-                    If ECTDevices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
+                    If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then
                         ' Only the several-rows branch forces the address type to factory-name
                         ' addressing when the device is ELF-oriented.
                         ctrl.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.FloatingIndirizzoFactoryName
@@ -269,7 +269,7 @@ Partial Friend Class DisplayManager
                     Select Case ctrl.tipo
                         Case 11, 13 'MEMDUMP
                         Case Else
-                            If ECTDevices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then ctrl.VarAddressAndSize.VarSource.CustomSize(IsGridVisible) = ctrl.DtbNByte
+                            If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ctrl.DbMisBasePuro_get()).ElfOriented Then ctrl.VarAddressAndSize.VarSource.CustomSize(IsGridVisible) = ctrl.DtbNByte
                     End Select
 
                     ctrl.CondizioneRispettoADatabase = 2
@@ -541,7 +541,7 @@ Partial Friend Class DisplayManager
                 ' recalculated. Otherwise it is recalculated only when the address is bad but
                 ' still readable.
                 If Not verificaIndirizzo Or Not ctrl.VarAddressAndSize.AddressIsOk(IsGridVisible) And Not ctrl.VarAddressAndSize.VarSource.Illeggibile() Then
-                    ctrl.VarAddressAndSize.RicalcolaIndirizzoASize(ECTDevices(0).ECTCommObj, ctrl.DbMisBasePuro_get(), IsGridVisible)
+                    ctrl.VarAddressAndSize.RicalcolaIndirizzoASize(AppContext.AppContext.Devices(0).ECTCommObj, ctrl.DbMisBasePuro_get(), IsGridVisible)
                     Dim titolo As String
                     ' For any other address type the title is left as it is.
                     Select Case ctrl.VarAddressAndSize.VarSource.Type
