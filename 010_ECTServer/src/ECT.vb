@@ -1063,7 +1063,7 @@ Public Class ECT
    End Function
 
    Private Function GetMessageManagerName() As String
-      Return "EFI_ECTDN_SERVER_MSG_MANAGER"
+      Return "ELVENO_ECTDN_SERVER_MSG_MANAGER"
    End Function
 
    Private Sub InitLineTypes()

@@ -33,4 +33,23 @@ Partial Public Module ProcessAndWindowModule
         Return Not FindProcessByWindowNameBool("ELVENO_ECTDN_MAINMENU_MSG_MANAGER")
     End Function
 
+    ''' <summary>
+    ''' The name of the program the process runs. Under Mono every managed program's process is
+    ''' named after the runtime (mono-sgen); its program is the .exe on its command line.
+    ''' </summary>
+    Public Function ProgramNameOfProcess(ByVal p As Process) As String
+        Dim name As String = p.ProcessName
+        If Not name.StartsWith("mono") Then Return name
+        Try
+            For Each arg As String In IO.File.ReadAllText("/proc/" & p.Id & "/cmdline").Split(ChrW(0))
+                If arg.EndsWith(".exe", StringComparison.OrdinalIgnoreCase) Then
+                    arg = arg.Substring(arg.LastIndexOfAny(New Char() {"/"c, "\"c}) + 1)
+                    Return arg.Substring(0, arg.Length - 4)
+                End If
+            Next
+        Catch ex As Exception
+        End Try
+        Return name
+    End Function
+
 End Module

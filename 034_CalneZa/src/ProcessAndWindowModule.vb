@@ -9,7 +9,10 @@ Public Module ProcessAndWindowModule
 
     Private Declare Function GetBinaryType Lib "Kernel32.dll" (ByVal Linkname As String, ByRef BinType As BinaryType) As Integer
 
-    Private Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
+    ' Plain ANSI strings: Mono's marshalling of a Declare's String (VBByRefStr) fails on Nothing.
+    <Runtime.InteropServices.DllImport("user32", EntryPoint:="FindWindowA", CharSet:=Runtime.InteropServices.CharSet.Ansi)>
+    Private Function FindWindow(ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
+    End Function
 
     Public Sub ClearWindowHandle(ByVal lpWindowName As String)
         ' ONLY FOR COMPATIBILITY
@@ -44,7 +47,7 @@ Public Module ProcessAndWindowModule
             ' Mono reads a process name only when asked, and throws for a process that has ended
             ' since the list was taken: that process is passed over.
             Try
-                If p.ProcessName.ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
+                If ProgramNameOfProcess(p).ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
 
                     Return True
 
@@ -66,7 +69,7 @@ Public Module ProcessAndWindowModule
         arrayProc = Process.GetProcesses()
         For Each p In arrayProc
             Try
-                If p.ProcessName.ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
+                If ProgramNameOfProcess(p).ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
 
                     Return FilteredFindWindow(lpClassName, lpWindowName, TrueFindWindow)
 
@@ -87,7 +90,7 @@ Public Module ProcessAndWindowModule
         p = New Process
         arrayProc = Process.GetProcesses()
         For Each p In arrayProc
-            If p.ProcessName.ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
+            If ProgramNameOfProcess(p).ToUpper.StartsWith(GetProcessNameFromWindowName(lpWindowName).ToUpper) Then
                 Return_List.Add(FilteredFindWindow(lpClassName, lpWindowName, TrueFindWindow))
             End If
         Next

@@ -1,14 +1,31 @@
 /* Stand-in for the Windows user32.dll calls the suite reaches that Mono does not serve. Built as
  * Bin/libuser32.so, the name Mono probes for "user32" and "user32.dll". RegisterWindowMessage
  * gives every process the same id for the same name (ignoring case, from 0xC000 on), kept in
- * <temp>/user32-window-messages.txt. Windows of other processes are not reachable here: look-ups
- * find none, messages to them are not posted, and no key reads as pressed. */
+ * <temp>/user32-window-messages.txt.
+ * Windows of other processes are reached through the X display in DISPLAY, where Mono's Windows
+ * Forms keeps every window: FindWindowA finds a top-level window by its title (the class name is
+ * ignored) and gives its Mono handle (the client window inside it); IsWindow and IsWindowVisible
+ * ask the X server. PostMessageA and SendMessageA to a window of another process send the X
+ * ClientMessage "_SWF_PostMessageAtom" that Mono's X11 driver turns into a posted message (window,
+ * message, wParam, lParam; 32 bits each). SendMessageA returns 0 once the event is sent: it does
+ * not wait for the answer. A WM_COPYDATA block is copied, before the send, into the file
+ * <temp>/user32-copydata.bin, which every process that loads this library maps at the same
+ * address, and lParam points at the copy there (a ring: a block stays readable until 4 MiB of
+ * later blocks have passed). Messages to windows of the sending process itself are left to Mono,
+ * as before: nothing is posted. Without a display every look-up finds nothing and nothing is
+ * posted. No key reads as pressed, and no window is foreground. */
+#include <X11/Xlib.h>
+#include <X11/extensions/XRes.h>
 #include <fcntl.h>
+#include <pthread.h>
+#include <stdint.h>
 #include <stdio.h>
 #include <stdlib.h>
 #include <string.h>
 #include <strings.h>
 #include <sys/file.h>
+#include <sys/mman.h>
+#include <sys/stat.h>
 #include <unistd.h>
 
 unsigned int RegisterWindowMessageA(const char *name) {
@@ -35,9 +52,167 @@ unsigned int RegisterWindowMessageA(const char *name) {
 
 unsigned int RegisterWindowMessage(const char *name) { return RegisterWindowMessageA(name); }
 
-void *FindWindowA(const char *className, const char *windowName) { (void)className; (void)windowName; return NULL; }
-int IsWindow(void *hWnd) { (void)hWnd; return 0; }
-void *PostMessageA(void *hWnd, int msg, int wParam, int lParam) { (void)hWnd; (void)msg; (void)wParam; (void)lParam; return NULL; }
+#define WM_COPYDATA 0x4A
+#define COPYDATA_AT ((char *)0x30000000)  /* below 2 GiB: the address travels in 32 bits */
+#define COPYDATA_SIZE (4 << 20)
+
+typedef struct { void *dwData; int cbData; void *lpData; } COPYDATASTRUCT;
+
+static pthread_mutex_t lock = PTHREAD_MUTEX_INITIALIZER;
+static Display *dpy;
+static int triedDisplay, xError, copyFd = -1;
+static XErrorHandler otherHandler;
+
+/* Errors of this library's own connection (a window that is gone) are noted; those of Mono's
+ * connection go on to the handler that was there before. */
+static int onXError(Display *d, XErrorEvent *e) {
+    if (d == dpy) { xError = 1; return 0; }
+    return otherHandler ? otherHandler(d, e) : 0;
+}
+
+static Display *display(void) {
+    if (!triedDisplay) {
+        triedDisplay = 1;
+        dpy = XOpenDisplay(NULL);
+        if (dpy) otherHandler = XSetErrorHandler(onXError);
+    }
+    return dpy;
+}
+
+/* The shared WM_COPYDATA area, mapped at the same address in every process that loads this. */
+__attribute__((constructor)) static void mapCopyData(void) {
+    char path[512];
+    const char *t = getenv("TMPDIR");
+    snprintf(path, sizeof path, "%s/user32-copydata.bin", (t && *t) ? t : "/tmp");
+    copyFd = open(path, O_RDWR | O_CREAT, 0666);
+    if (copyFd < 0) return;
+    fchmod(copyFd, 0666);
+    if (ftruncate(copyFd, COPYDATA_SIZE) != 0
+        || mmap(COPYDATA_AT, COPYDATA_SIZE, PROT_READ | PROT_WRITE, MAP_SHARED | MAP_FIXED_NOREPLACE, copyFd, 0) != COPYDATA_AT) {
+        close(copyFd);
+        copyFd = -1;
+    }
+}
+
+/* Copies the block after the ring's next-offset word; returns its address there, or NULL. */
+static void *copyDataBlock(const COPYDATASTRUCT *cds) {
+    unsigned int *next = (unsigned int *)COPYDATA_AT;
+    size_t need = (sizeof *cds + (size_t)(cds->cbData > 0 ? cds->cbData : 0) + 7) & ~(size_t)7;
+    COPYDATASTRUCT *to;
+    if (copyFd < 0 || need > COPYDATA_SIZE - 8) return NULL;
+    flock(copyFd, LOCK_EX);
+    if (*next < 8 || *next + need > COPYDATA_SIZE) *next = 8;
+    to = (COPYDATASTRUCT *)(COPYDATA_AT + *next);
+    *next += need;
+    flock(copyFd, LOCK_UN);
+    to->dwData = cds->dwData;
+    to->cbData = cds->cbData;
+    to->lpData = (char *)(to + 1);
+    if (cds->cbData > 0 && cds->lpData) memcpy(to->lpData, cds->lpData, cds->cbData);
+    return to;
+}
+
+static Window titled(Display *d, Window parent, const char *title, int depth) {
+    Window root, up, *kids = NULL, found = 0;
+    unsigned int n, i;
+    char *name;
+    if (!XQueryTree(d, parent, &root, &up, &kids, &n)) return 0;
+    for (i = 0; i < n && !found; i++) {
+        name = NULL;
+        if (XFetchName(d, kids[i], &name) && name) {
+            if (strcasecmp(name, title) == 0) found = kids[i];
+            XFree(name);
+        } else if (depth > 0) {
+            found = titled(d, kids[i], title, depth - 1);  /* a window manager's frame */
+        }
+    }
+    if (kids) XFree(kids);
+    return found;
+}
+
+/* The process that owns the window, from the X-Resource extension; 0 when unknown. */
+static pid_t ownerPid(Display *d, Window w) {
+    XResClientIdSpec spec = { w, XRES_CLIENT_ID_PID_MASK };
+    XResClientIdValue *ids = NULL;
+    long n = 0, i;
+    pid_t pid = 0;
+    if (XResQueryClientIds(d, 1, &spec, &n, &ids) != Success) return 0;
+    for (i = 0; i < n && pid <= 0; i++) pid = XResGetClientPid(&ids[i]);
+    XResClientIdsDestroy(n, ids);
+    return pid > 0 ? pid : 0;
+}
+
+void *FindWindowA(const char *className, const char *windowName) {
+    Display *d;
+    Window w = 0, root, up, *kids = NULL;
+    unsigned int n;
+    (void)className;
+    if (!windowName || !*windowName) return NULL;
+    pthread_mutex_lock(&lock);
+    if ((d = display())) {
+        w = titled(d, DefaultRootWindow(d), windowName, 1);
+        /* Mono's handle is the client window, the first child of the titled (whole) window. */
+        if (w && XQueryTree(d, w, &root, &up, &kids, &n) && n > 0) w = kids[0];
+        if (kids) XFree(kids);
+    }
+    pthread_mutex_unlock(&lock);
+    return (void *)(uintptr_t)w;
+}
+
+static int attributes(void *hWnd, XWindowAttributes *a) {
+    Display *d;
+    int ok = 0;
+    if (!hWnd) return 0;
+    pthread_mutex_lock(&lock);
+    if ((d = display())) {
+        xError = 0;
+        ok = XGetWindowAttributes(d, (Window)(uintptr_t)hWnd, a) && !xError;
+    }
+    pthread_mutex_unlock(&lock);
+    return ok;
+}
+
+int IsWindow(void *hWnd) { XWindowAttributes a; return attributes(hWnd, &a); }
+int IsWindowVisible(void *hWnd) { XWindowAttributes a; return attributes(hWnd, &a) && a.map_state == IsViewable; }
+
+/* Sends the message to a window of another process; 1 when the event went out. */
+static int post(void *hWnd, int msg, long wParam, long lParam) {
+    Display *d;
+    XEvent e;
+    int sent = 0;
+    if (!hWnd) return 0;
+    pthread_mutex_lock(&lock);
+    if ((d = display()) && ownerPid(d, (Window)(uintptr_t)hWnd) != getpid()) {
+        memset(&e, 0, sizeof e);
+        e.xclient.type = ClientMessage;
+        e.xclient.window = (Window)(uintptr_t)hWnd;
+        e.xclient.message_type = XInternAtom(d, "_SWF_PostMessageAtom", False);
+        e.xclient.format = 32;
+        e.xclient.data.l[0] = (long)(uintptr_t)hWnd;
+        e.xclient.data.l[1] = msg;
+        e.xclient.data.l[2] = wParam;
+        e.xclient.data.l[3] = lParam;
+        xError = 0;
+        XSendEvent(d, e.xclient.window, False, 0, &e);
+        XSync(d, False);
+        sent = !xError;
+    }
+    pthread_mutex_unlock(&lock);
+    return sent;
+}
+
+void *PostMessageA(void *hWnd, int msg, int wParam, int lParam) { return (void *)(intptr_t)post(hWnd, msg, wParam, lParam); }
+
+void *SendMessageA(void *hWnd, int msg, intptr_t wParam, intptr_t lParam) {
+    if (msg == WM_COPYDATA && lParam) {
+        void *block = copyDataBlock((const COPYDATASTRUCT *)lParam);
+        if (!block) return NULL;
+        lParam = (intptr_t)block;
+    }
+    post(hWnd, msg, (int)wParam, (int)lParam);
+    return NULL;
+}
+
 short GetKeyState(int virtKey) { (void)virtKey; return 0; }
 short GetAsyncKeyState(int vKey) { (void)vKey; return 0; }
 int GetForegroundWindow(void) { return 0; }

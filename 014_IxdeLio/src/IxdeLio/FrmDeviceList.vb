@@ -625,9 +625,9 @@ NEWINPUTBOX:
     End Sub
     Public Sub DeleteDatabase()
         Dim MyxRet As MsgBoxResult
-        Dim bCalibrationIsActive As Boolean = ProcessDefinedByWindowNameExists("EFI_ECTDN_CALIBRATION_MSG_MANAGER")
-        Dim bdisplayIsActive As Boolean = ProcessDefinedByWindowNameExists("EFI_ECTDN_DISPLAY_MSG_MANAGER")
-        Dim bProgrammerIsActive As Boolean = ProcessDefinedByWindowNameExists("EFI_ECTDN_PROGRAMMER_MSG_MANAGER")
+        Dim bCalibrationIsActive As Boolean = ProcessDefinedByWindowNameExists("ELVENO_ECTDN_CALIBRATION_MSG_MANAGER")
+        Dim bdisplayIsActive As Boolean = ProcessDefinedByWindowNameExists("ELVENO_ECTDN_DISPLAY_MSG_MANAGER")
+        Dim bProgrammerIsActive As Boolean = ProcessDefinedByWindowNameExists("ELVENO_ECTDN_PROGRAMMER_MSG_MANAGER")
 
         ' Deletion is refused while the calibration, display or programmer tool is running,
         ' detected by its window name.

@@ -28,7 +28,7 @@ Module MemInterfaceModule
 #Region "Interface WindowsMessages"
 
     Public Function GetProgrammerWindowName() As String
-        GetProgrammerWindowName = "EFI_ECTDN_PROGRAMMER_MSG_MANAGER"
+        GetProgrammerWindowName = "ELVENO_ECTDN_PROGRAMMER_MSG_MANAGER"
     End Function
 
     Public Sub NotifyMainMenu(ByVal pFLAG As Integer)

@@ -10,7 +10,7 @@ Module CalibrationNotifier
     ''' literal.
     ''' </summary>
     Public Function GetDisplayManagerWindowName() As String 'creazione stringa nome SharedWindowMessageManager
-        Return "EFI_ECTDN_DISPLAY_MSG_MANAGER"
+        Return "ELVENO_ECTDN_DISPLAY_MSG_MANAGER"
     End Function
     Public Sub NotifyMainMenu(b As Integer)
         Dim hWnd As IntPtr
@@ -42,22 +42,22 @@ Module CalibrationNotifier
         Dim hWnd As IntPtr
         Select Case b
             Case 2
-                hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_CALIBRATION_MSG_MANAGER")
+                hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_CALIBRATION_MSG_MANAGER")
                 If hWnd <> 0 Then
                     PostMessageA(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_LANGUAGE, W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel, 0)
                 End If
             Case 3
-                hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_DISPLAY_MSG_MANAGER")
+                hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_DISPLAY_MSG_MANAGER")
                 If hWnd <> 0 Then
                     PostMessageA(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_LANGUAGE, W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel, 0)
                 End If
             Case 4
-                hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_DEVICEEDITOR_MSG_MANAGER")
+                hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_DEVICEEDITOR_MSG_MANAGER")
                 If hWnd <> 0 Then
                     PostMessageA(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_LANGUAGE, W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel, 0)
                 End If
             Case 5
-                hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_PROGRAMMER_MSG_MANAGER")
+                hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_PROGRAMMER_MSG_MANAGER")
                 If hWnd <> 0 Then
                     PostMessageA(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_LANGUAGE, W7kHE9rWcbWLx9JQ3mTM.AppState.ThresholdLevel, 0)
                 End If
@@ -236,7 +236,7 @@ Module CalibrationNotifier
         Dim hWnd As IntPtr
         ' As in NotifyMainMenu, errors are ignored and a failed lookup sends nothing.
         On Error Resume Next
-        hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_DEVICEEDITOR_MSG_MANAGER")
+        hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_DEVICEEDITOR_MSG_MANAGER")
         If hWnd <> 0 Then
             CalneZa.MessageModule.SuperSendMessage(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_RELOAD_DEVICE, 3, b)
         End If
@@ -348,7 +348,7 @@ Module CalibrationNotifier
         ' three notifiers below.
         Dim notifyValue As Integer
         Try
-            hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_CALIBRATION_MSG_MANAGER")
+            hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_CALIBRATION_MSG_MANAGER")
             If hWnd.ToInt32 <> 0 Then
                 CalneZa.MessageModule.SuperSendMessage(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONGRAPHICPARAMETERCHANGED, 3, notifyValue)
             End If
@@ -361,7 +361,7 @@ Module CalibrationNotifier
         Dim hWnd As IntPtr
         Dim notifyValue As Integer
         Try
-            hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_CALIBRATION_MSG_MANAGER")
+            hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_CALIBRATION_MSG_MANAGER")
             If hWnd.ToInt32 <> 0 Then
                 CalneZa.MessageModule.SuperSendMessage(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONBPVISIBILITYCHANGED, 3, notifyValue)
             End If
@@ -374,7 +374,7 @@ Module CalibrationNotifier
         Dim hWnd As IntPtr
         Dim notifyValue As Integer
         Try
-            hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_CALIBRATION_MSG_MANAGER")
+            hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_CALIBRATION_MSG_MANAGER")
             If hWnd.ToInt32 <> 0 Then
                 CalneZa.MessageModule.SuperSendMessage(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONDYNAMICEDITPOINTCHANGED, 3, notifyValue)
             End If
@@ -387,7 +387,7 @@ Module CalibrationNotifier
         Dim hWnd As IntPtr
         Dim notifyValue As Integer
         Try
-            hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "EFI_ECTDN_CALIBRATION_MSG_MANAGER")
+            hWnd = CalneZa.ProcessAndWindowModule.GetWindowHandleFromWindowName(Nothing, "ELVENO_ECTDN_CALIBRATION_MSG_MANAGER")
             If hWnd.ToInt32 <> 0 Then
                 CalneZa.MessageModule.SuperSendMessage(hWnd, CalneZa.CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONCONFIRMATIONSCHANGED, 3, notifyValue)
             End If

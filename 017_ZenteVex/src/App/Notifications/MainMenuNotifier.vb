@@ -28,7 +28,7 @@ Module MainMenuNotifier
     Public Function ProgrammerMessageManagerName() As String
         Dim managerName As String
         '08-03-2013: carrello x
-        managerName = "EFI_ECTDN_PROGRAMMER_MSG_MANAGER"
+        managerName = "ELVENO_ECTDN_PROGRAMMER_MSG_MANAGER"
         ProgrammerMessageManagerName = managerName
     End Function
 
