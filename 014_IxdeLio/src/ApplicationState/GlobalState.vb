@@ -37,7 +37,7 @@ Module GlobalState
     Public Function GetDeviceListWindowName() As String
         ' The messaging window uses this exact caption, and other tools find it by this name.
         ' Changing the text breaks that lookup.
-        GetDeviceListWindowName = "ELVENO_ECTDN_DEVICELIST_MSG_MANAGER"
+        GetDeviceListWindowName = "ELVENO_ECTDN_DEVICEEDITOR_MSG_MANAGER"
     End Function
 
     'sub che avvisa l'applicazione dello stato dell'applicazione corrente attraverso il codice
