@@ -111,7 +111,7 @@ Public Module ProcessAndWindowModule
             Case "ELVENO_ECTDN_DISPLAY_MSG_MANAGER"
                 Return "MelriZa"
             Case "ELVENO_ECTDN_DEVICEEDITOR_MSG_MANAGER"
-                Return "IxdeLio2"
+                Return "IxdeLio"
             Case "ELVENO_ECTDN_PROGRAMMER_MSG_MANAGER"
                 Return "ZenteVex"
             Case "ELVENO_ECTDN_CHARTINGTOOL_MSG_MANAGER"
