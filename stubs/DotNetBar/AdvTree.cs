@@ -63,6 +63,8 @@ namespace DevComponents.AdvTree
         public DevComponents.DotNetBar.ElementStyle StyleMouseOver { get; set; }
         public Node Parent { get; internal set; }
         public override string ToString() { return text; }
+            /// <summary>Where the cell is drawn: the first cell is its node's text.</summary>
+        public Rectangle Bounds { get { return Parent != null ? Parent.Bounds : Rectangle.Empty; } }
     }
 
     public class CellCollection : Collection<Cell>
@@ -167,6 +169,8 @@ namespace DevComponents.AdvTree
             }
         }
         public override string ToString() { return Text; }
+            /// <summary>Where the node is drawn in its tree.</summary>
+        public Rectangle Bounds { get { return View.Bounds; } }
     }
 
     public enum eTreeAction { Code, Mouse, Keyboard }
@@ -307,5 +311,19 @@ namespace DevComponents.Tree
         public int CommandMouseOverBackColorGradientAngle { get; set; }
         public eColorSchemePart ExpandLineColorSchemePart { get; set; }
         public new Node SelectedNode { get { return base.SelectedNode as Node; } set { base.SelectedNode = value; } }
+        float zoom = 1f;
+        Font unzoomedFont;
+        /// <summary>Scale of the drawing (1 = 100%): the tree's text is drawn at that scale.</summary>
+        public float Zoom
+        {
+            get { return zoom; }
+            set
+            {
+                if (value <= 0) return;
+                if (unzoomedFont == null) unzoomedFont = Font;
+                zoom = value;
+                Font = new Font(unzoomedFont.FontFamily, unzoomedFont.Size * value, unzoomedFont.Style);
+            }
+        }
     }
 }

@@ -202,7 +202,7 @@ Partial Public Class frmDeviceChannel
         ApplicationRuntime.PollingModule.WaitForPendingWorker()
 
 
-        CalneZa.EvneZa.Carico_lingua_form(AppContext.AppContext.LanguageFile, OperatorName, Me, Me.Name, False)
+        CalneZa.EvneZa.Carico_lingua_form(AppContext.AppContext.LanguageData, OperatorName, Me, Me.Name, False)
 
         LangNameColumn = "VarNameL" & Trim(Str(ThresholdLevel))
         LangDescColumn = "DescL" & Trim(Str(ThresholdLevel))
@@ -367,9 +367,9 @@ Partial Public Class frmDeviceChannel
             If ControlCache.ContainsKey(RetryCount) Then
                 For Each itemCtrlw As CtrlWinClass In ControlCache.Item(RetryCount).Values
                     If itemCtrlw.CtrlAggiornabile Then
-                        If AppContext.AppContext.CommunicationDevices(0).ECTCommObj.DevIDVAR.ContainsKey(itemCtrlw.DbMisBasePuro_get()) Then
-                            MachineLine = AppContext.AppContext.CommunicationDevices(0).ECTCommObj.DevIDVAR(itemCtrlw.DbMisBasePuro_get()).LineString_Application
-                            MachineBitRate = AppContext.AppContext.CommunicationDevices(0).ECTCommObj.DevIDVAR(itemCtrlw.DbMisBasePuro_get()).BitRate_Application
+                        If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.ContainsKey(itemCtrlw.DbMisBasePuro_get()) Then
+                            MachineLine = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(itemCtrlw.DbMisBasePuro_get()).LineString_Application
+                            MachineBitRate = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(itemCtrlw.DbMisBasePuro_get()).BitRate_Application
                             Exit For
                         End If
                     End If
@@ -863,8 +863,8 @@ Partial Public Class frmDeviceChannel
             Dim BDeviceIsMain As Boolean = False
             myDeviceMAIN = ""
             Dim DeviceDS As Data.DataSet = CurrentDeviceDataSet()
-            TalvaLor.DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommunicationDevices(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, IsGridVisible, BDeviceIsMain, True, True, DeviceDS, CurrentDeviceIsEncrypted(), AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_CompleteFormFullPath_FromUnknown(FileNameApertoDallUltimoRibaltamento), myDeviceMAIN)
-            Dim btabespcf As Boolean = AppContext.AppContext.CommunicationDevices(0).ECTCommObj.DevIDVAR(myDeviceMAIN).ElfOriented
+            TalvaLor.DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, IsGridVisible, BDeviceIsMain, True, True, DeviceDS, CurrentDeviceIsEncrypted(), AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_CompleteFormFullPath_FromUnknown(FileNameApertoDallUltimoRibaltamento), myDeviceMAIN)
+            Dim btabespcf As Boolean = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(myDeviceMAIN).ElfOriented
             ' CurrentConfig.ElfOriented is set from the opened device here. The descriptor,
             ' calibration and channel refreshes and the reselect branches read it afterwards, so
             ' this method runs first in every refresh sequence.
@@ -1073,10 +1073,10 @@ Partial Public Class frmDeviceChannel
             Dim BDeviceIsMain As Boolean = False
             myDeviceMAIN = ""
             Dim DeviceDS As Data.DataSet = CurrentDeviceDataSet()
-            TalvaLor.DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.CommunicationDevices(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, IsGridVisible, BDeviceIsMain, True, True, DeviceDS, CurrentDeviceIsEncrypted(), AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_CompleteFormFullPath_FromUnknown(FileNameApertoDallUltimoRibaltamento), myDeviceMAIN)
+            TalvaLor.DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, IsGridVisible, BDeviceIsMain, True, True, DeviceDS, CurrentDeviceIsEncrypted(), AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_CompleteFormFullPath_FromUnknown(FileNameApertoDallUltimoRibaltamento), myDeviceMAIN)
 
 
-            Dim btabespcf As Boolean = AppContext.AppContext.CommunicationDevices(0).ECTCommObj.DevIDVAR(myDeviceMAIN).ElfOriented
+            Dim btabespcf As Boolean = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(myDeviceMAIN).ElfOriented
             CurrentConfig.ElfOriented = btabespcf
             If CurrentDeviceDataSet.Tables.Contains(CurrentConfig.TableName) Then
                 Dim currentDtb As Data.DataTable
@@ -1573,13 +1573,13 @@ Partial Public Class frmDeviceChannel
             Dim aDeviceName() As String
             ReDim aDeviceName(-1)
             Dim aResult As Microsoft.VisualBasic.MsgBoxResult
-            aResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageFile, AppContext.AppContext.MessageFile, OperatorName, MsgBoxStyle.OkOnly, 196, aDeviceName)
+            aResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 196, aDeviceName)
         End If
         If MachineBitRate > 0 And Not selectedBitRate = MachineBitRate Then
             Dim aDeviceName() As String
             ReDim aDeviceName(-1)
             Dim aResult As Microsoft.VisualBasic.MsgBoxResult
-            aResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageFile, AppContext.AppContext.MessageFile, OperatorName, MsgBoxStyle.OkOnly, 195, aDeviceName)
+            aResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 195, aDeviceName)
         End If
 
 
@@ -1660,7 +1660,7 @@ Partial Public Class frmDeviceChannel
         If ListaDevice.SelectedCells.Count > 0 Then
             If ListaDevice.Rows(ListaDevice.SelectedCells.Item(0).RowIndex).Cells.Item("FileName").Style.BackColor = Color.Red Then
                 Dim aResult As Microsoft.VisualBasic.MsgBoxResult
-                aResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageFile, AppContext.AppContext.MessageFile, OperatorName, MsgBoxStyle.OkOnly, 96, strMessage)
+                aResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 96, strMessage)
 
 
             End If

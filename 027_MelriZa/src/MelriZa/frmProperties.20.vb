@@ -58,7 +58,7 @@ Partial Public Class frmProperties
                                     ' CurrentConfig and ColumnDefinitions(0) are the input to
                                     ' frmDeviceChannel, and the dialog's result is read back from
                                     ' them afterwards.
-                                    With AppState.CurrentConfig
+                                    With MelriZaCommonModule.CurrentConfig
                                         .GroupCode = CalibrationLoader.StoredText
                                         .GroupCount = CalibrationLoader.StoredCount
                                         ' PendingPath and OSTVersion are cleared here and again
@@ -72,15 +72,15 @@ Partial Public Class frmProperties
                                         ' ReDim without Preserve drops any earlier definitions,
                                         ' leaving one entry that holds the current channel
                                         ' selection.
-                                        ReDim AppState.ColumnDefinitions(0)
-                                        AppState.ColumnDefinitions(0).Reset()
+                                        ReDim MelriZaCommonModule.ColumnDefinitions(0)
+                                        MelriZaCommonModule.ColumnDefinitions(0).Reset()
 
                                         ' With more than one row no channel is preselected.
                                         ' Alignment -1 marks "no index".
-                                        If AppState.ItemControllers(DevIndex).GetRowCount() > 1 Then
+                                        If MelriZaCommonModule.ItemControllers(DevIndex).GetRowCount() > 1 Then
 
-                                            AppState.ColumnDefinitions(0).Name = ""
-                                            AppState.ColumnDefinitions(0).Alignment = -1
+                                            MelriZaCommonModule.ColumnDefinitions(0).Name = ""
+                                            MelriZaCommonModule.ColumnDefinitions(0).Alignment = -1
 
                                             .AddressType = False
                                             .ItCanAddressDescriptorAttribute = False
@@ -95,8 +95,8 @@ Partial Public Class frmProperties
                                                 Case TipoDisplayEnum.Condition, TipoDisplayEnum.DampedMachineAnalog, TipoDisplayEnum.MeasureMassAnalog, TipoDisplayEnum.UncompensatedMeasureMassAnalogCA
                                                     ' Salvataggio Channel Address and Size in definizione di disposizione (i)
 
-                                                    AppState.ColumnDefinitions(0).Name = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
-                                                    AppState.ColumnDefinitions(0).Alignment = FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex
+                                                    MelriZaCommonModule.ColumnDefinitions(0).Name = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
+                                                    MelriZaCommonModule.ColumnDefinitions(0).Alignment = FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex
 
                                                     .AddressType = True
                                                     .ItCanAddressDescriptorAttribute = False
@@ -105,39 +105,39 @@ Partial Public Class frmProperties
                                                 Case TipoDisplayEnum.BiVectorialDisplay
                                                     ' Salvataggio Calibrration Values Address and Size in definizione di disposizione (i)
 
-                                                    AppState.ColumnDefinitions(0).Name = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
-                                                    AppState.ColumnDefinitions(0).Alignment = FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex
+                                                    MelriZaCommonModule.ColumnDefinitions(0).Name = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
+                                                    MelriZaCommonModule.ColumnDefinitions(0).Alignment = FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex
 
                                                     .AddressType = True
                                                     .ItCanAddressDescriptorAttribute = True
-                                                    .SelectedDescriptor = AppState.FormStates(FormController.ActiveControl.windowindex).Base.Descriptor
+                                                    .SelectedDescriptor = MelriZaCommonModule.FormStates(FormController.ActiveControl.windowindex).Base.Descriptor
                                                     .SelectedAttributeName = "CalibrationValues"
 
                                                 Case TipoDisplayEnum.TridimensionalBiVectorialDisplay
 
-                                                    AppState.ColumnDefinitions(0).Name = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
-                                                    AppState.ColumnDefinitions(0).Alignment = FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex
+                                                    MelriZaCommonModule.ColumnDefinitions(0).Name = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
+                                                    MelriZaCommonModule.ColumnDefinitions(0).Alignment = FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex
 
                                                     .AddressType = True
                                                     .ItCanAddressDescriptorAttribute = True
-                                                    .SelectedDescriptor = AppState.FormStates(FormController.ActiveControl.windowindex).Base.Descriptor
+                                                    .SelectedDescriptor = MelriZaCommonModule.FormStates(FormController.ActiveControl.windowindex).Base.Descriptor
                                                     .SelectedAttributeName = "CalibrationCurves"
 
                                                 Case TipoDisplayEnum.TridimensionalMapDisplay
 
-                                                    AppState.ColumnDefinitions(0).Name = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
-                                                    AppState.ColumnDefinitions(0).Alignment = FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex
+                                                    MelriZaCommonModule.ColumnDefinitions(0).Name = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
+                                                    MelriZaCommonModule.ColumnDefinitions(0).Alignment = FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex
 
                                                     .AddressType = True
                                                     .ItCanAddressDescriptorAttribute = True
-                                                    .SelectedDescriptor = AppState.FormStates(FormController.ActiveControl.windowindex).Base.Descriptor
+                                                    .SelectedDescriptor = MelriZaCommonModule.FormStates(FormController.ActiveControl.windowindex).Base.Descriptor
                                                     .SelectedAttributeName = "CalibrationMaps"
 
                                                 ' Other display types preselect nothing, unless the
                                                 ' click is on row 3.
                                                 Case Else
-                                                    AppState.ColumnDefinitions(0).Name = ""
-                                                    AppState.ColumnDefinitions(0).Alignment = -1
+                                                    MelriZaCommonModule.ColumnDefinitions(0).Name = ""
+                                                    MelriZaCommonModule.ColumnDefinitions(0).Alignment = -1
 
                                                     .AddressType = False
                                                     .ItCanAddressDescriptorAttribute = False
@@ -151,25 +151,25 @@ Partial Public Class frmProperties
                                                         ' On an ElfOriented device the row 3 text is a
                                                         ' channel name. Text starting with "*" or "0x" is
                                                         ' not taken as a name.
-                                                        If AppContext.AppContext.ListElaboratori(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
+                                                        If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
                                                             Dim labeltext As String
 
-                                                            labeltext = _mainGrid.Rows(3).Cells(ValoreColonna).Value
+                                                            labeltext = _mainGrid.Rows(3).Cells(_valueColumn).Value
                                                             If Not labeltext.StartsWith("*") And Not labeltext.StartsWith("0x") Then
-                                                                AppState.ColumnDefinitions(0).Name = labeltext
+                                                                MelriZaCommonModule.ColumnDefinitions(0).Name = labeltext
                                                             End If
                                                         Else
                                                             Dim labeltextAddress As String
 
-                                                            labeltextAddress = _mainGrid.Rows(3).Cells(ValoreColonna).Value
+                                                            labeltextAddress = _mainGrid.Rows(3).Cells(_valueColumn).Value
 
                                                             ' On other devices row 3 holds "*N", which gives
                                                             ' index N. For example "*12" becomes Alignment 12
                                                             ' with an empty Name. Val stops at the first
                                                             ' non-digit, so "*abc" gives 0.
                                                             If labeltextAddress.StartsWith("*") Then
-                                                                AppState.ColumnDefinitions(0).Name = ""
-                                                                AppState.ColumnDefinitions(0).Alignment = Val(labeltextAddress.Replace("*", ""))
+                                                                MelriZaCommonModule.ColumnDefinitions(0).Name = ""
+                                                                MelriZaCommonModule.ColumnDefinitions(0).Alignment = Val(labeltextAddress.Replace("*", ""))
                                                             End If
                                                         End If
                                                     End If
@@ -183,8 +183,8 @@ Partial Public Class frmProperties
 
                                     ' These snapshots are compared after the dialog to decide
                                     ' whether anything changed.
-                                    Dim vecchio As String = AppState.CurrentConfig.DeviceGroupName
-                                    Dim vecchioNome As String = AppState.ColumnDefinitions(0).Name
+                                    Dim vecchio As String = MelriZaCommonModule.CurrentConfig.DeviceGroupName
+                                    Dim vecchioNome As String = MelriZaCommonModule.ColumnDefinitions(0).Name
                                     DisabilitaTimer()
 
                                     ' Frozen is restored to its previous value, not to False, so a
@@ -194,8 +194,8 @@ Partial Public Class frmProperties
 
                                     AppContext.AppContext.Frozen = True
 
-                                    AppState.RetryCount = FormController.ActiveControl.windowindex
-                                    AppGateway.Forms.frmDeviceChannel.ShowDialog(Me)
+                                    MelriZaCommonModule.RetryCount = FormController.ActiveControl.windowindex
+                                    My.Forms.frmDeviceChannel.ShowDialog(Me)
                                     AppContext.AppContext.Frozen = myfroz
                                     AbilitaTimer()
 
@@ -204,7 +204,7 @@ Partial Public Class frmProperties
                                     ' Otherwise a change is either a different group, compared
                                     ' ignoring case, or a different channel name, compared with
                                     ' StrComp.
-                                    If AppState.CurrentConfig.DeviceGroupName <> "" And (UCase(AppState.CurrentConfig.DeviceGroupName) <> UCase(vecchio) Or StrComp(AppState.ColumnDefinitions(0).Name, vecchioNome) <> 0) Then
+                                    If MelriZaCommonModule.CurrentConfig.DeviceGroupName <> "" And (UCase(MelriZaCommonModule.CurrentConfig.DeviceGroupName) <> UCase(vecchio) Or StrComp(MelriZaCommonModule.ColumnDefinitions(0).Name, vecchioNome) <> 0) Then
 
                                         _hasChanges = True
 
@@ -217,13 +217,13 @@ Partial Public Class frmProperties
                                         newgroupName = ""
                                         newDeviceBaseName = ""
                                         newDeviceDescription = ""
-                                        AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(AppState.CurrentConfig.UnknowPath, newgroupName, newDeviceBaseName, newDeviceDescription)
+                                        AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(MelriZaCommonModule.CurrentConfig.UnknowPath, newgroupName, newDeviceBaseName, newDeviceDescription)
 
                                         FormController.ActiveControl.DbMis_set(newgroupName, newDeviceBaseName, newDeviceDescription)
 
                                         ' Only a change of group reloads the device data. A change
                                         ' of channel alone skips this block.
-                                        If UCase(AppState.CurrentConfig.DeviceGroupName) <> UCase(vecchio) Then
+                                        If UCase(MelriZaCommonModule.CurrentConfig.DeviceGroupName) <> UCase(vecchio) Then
                                             Dim filemis As String = ""
                                             Dim copyclidatabaseasim As System.Data.DataSet = New System.Data.DataSet
                                             Dim refreshDevice As Boolean
@@ -231,9 +231,9 @@ Partial Public Class frmProperties
                                             ' The device XML is read into a temporary DataSet.
                                             ' Properties, file name and colours are refreshed only
                                             ' if the read succeeds.
-                                            If AppContext.AppContext.DeviceCatalog.MyReadXML_device_MACRO(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteInterface, AppContext.AppContext.AlterDeviceMode, copyclidatabaseasim, FormController.ActiveControl.DbMisCompleto_get(), False, 0, False, False, 0, 0, True, refreshDevice, False, False) Then
+                                            If AppContext.AppContext.DeviceCatalog.MyReadXML_device_MACRO(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, copyclidatabaseasim, FormController.ActiveControl.DbMisCompleto_get(), False, 0, False, False, 0, 0, True, refreshDevice, False, False) Then
 
-                                                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.ListElaboratori(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, AppState.IsGridVisible, False, True, True, copyclidatabaseasim, refreshDevice, FormController.ActiveControl.DbMisCompleto_get(), filemis)
+                                                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, False, True, True, copyclidatabaseasim, refreshDevice, FormController.ActiveControl.DbMisCompleto_get(), filemis)
 
                                                 FormController.ActiveControl.DbMisBasePuro_set(filemis)
 
@@ -252,7 +252,7 @@ Partial Public Class frmProperties
                                             ' and the row is still shown.
                                             If EnabledRow(_appearanceGrid, 3) Then
                                                 Try
-                                                    _appearanceGrid.Rows(3).Cells(ValoreColonna).Style.BackColor = FormAndControlModule.GetNETColorFromInt(FormController.ActiveControl.CustomValueForecolor)
+                                                    _appearanceGrid.Rows(3).Cells(_valueColumn).Style.BackColor = FormAndControlModule.GetNETColorFromInt(FormController.ActiveControl.CustomValueForecolor)
                                                 Catch ex As Exception
                                                     CommonModuleAC.SuperDebugPrint(ex.Message)
                                                 End Try
@@ -261,7 +261,7 @@ Partial Public Class frmProperties
 
                                             If EnabledRow(_appearanceGrid, 5) Then
                                                 Try
-                                                    _appearanceGrid.Rows(5).Cells(ValoreColonna).Style.BackColor = FormAndControlModule.GetNETColorFromInt(FormController.ActiveControl.CustomValueBackcolor)
+                                                    _appearanceGrid.Rows(5).Cells(_valueColumn).Style.BackColor = FormAndControlModule.GetNETColorFromInt(FormController.ActiveControl.CustomValueBackcolor)
                                                 Catch ex As Exception
                                                     CommonModuleAC.SuperDebugPrint(ex.Message)
                                                 End Try
@@ -270,7 +270,7 @@ Partial Public Class frmProperties
 
                                             If EnabledRow(_appearanceGrid, 7) Then
                                                 Try
-                                                    _appearanceGrid.Rows(7).Cells(ValoreColonna).Style.BackColor = FormAndControlModule.GetNETColorFromInt(FormController.ActiveControl.CustomTitleForeColor)
+                                                    _appearanceGrid.Rows(7).Cells(_valueColumn).Style.BackColor = FormAndControlModule.GetNETColorFromInt(FormController.ActiveControl.CustomTitleForeColor)
                                                 Catch ex As Exception
                                                     CommonModuleAC.SuperDebugPrint(ex.Message)
                                                 End Try
@@ -279,7 +279,7 @@ Partial Public Class frmProperties
 
                                             If EnabledRow(_appearanceGrid, 9) Then
                                                 Try
-                                                    _appearanceGrid.Rows(9).Cells(ValoreColonna).Style.BackColor = FormAndControlModule.GetNETColorFromInt(FormController.ActiveControl.CustomTitleBackColor)
+                                                    _appearanceGrid.Rows(9).Cells(_valueColumn).Style.BackColor = FormAndControlModule.GetNETColorFromInt(FormController.ActiveControl.CustomTitleBackColor)
                                                 Catch ex As Exception
                                                     CommonModuleAC.SuperDebugPrint(ex.Message)
                                                 End Try
@@ -296,22 +296,22 @@ Partial Public Class frmProperties
                                         ' The chosen channel is written back to the control only
                                         ' when the controller has exactly one row, the same case
                                         ' in which it was preselected above.
-                                        If AppState.ItemControllers(DevIndex).GetRowCount() = 1 Then
+                                        If MelriZaCommonModule.ItemControllers(DevIndex).GetRowCount() = 1 Then
 
                                             Select Case FormController.ActiveControl.tipo
 
                                                 Case TipoDisplayEnum.Condition, TipoDisplayEnum.DampedMachineAnalog, TipoDisplayEnum.MeasureMassAnalog, TipoDisplayEnum.UncompensatedMeasureMassAnalogCA, TipoDisplayEnum.BiVectorialDisplay, TipoDisplayEnum.TridimensionalBiVectorialDisplay, TipoDisplayEnum.TridimensionalMapDisplay
 
                                                     ' Salvataggio Channel Address and Size in definizione di disposizione (i)
-                                                    FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName = AppState.ColumnDefinitions(0).Name
-                                                    FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex = AppState.ColumnDefinitions(0).Alignment
+                                                    FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName = MelriZaCommonModule.ColumnDefinitions(0).Name
+                                                    FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex = MelriZaCommonModule.ColumnDefinitions(0).Alignment
 
                                                     ' DtbChannelIndex is kept equal to the static table
                                                     ' index that was just set.
-                                                    FormController.ActiveControl.DtbChannelIndex = AppState.ColumnDefinitions(0).Alignment
+                                                    FormController.ActiveControl.DtbChannelIndex = MelriZaCommonModule.ColumnDefinitions(0).Alignment
 
                                                     ' Visto che non c'è LinkedDb Rigeneriamo l'AlternateDb
-                                                    AppState.ItemControllers(DevIndex).GetAlternateDbFromLinkedDb(FormController.ActiveControl)
+                                                    MelriZaCommonModule.ItemControllers(DevIndex).GetAlternateDbFromLinkedDb(FormController.ActiveControl)
 
                                                     Aggiorna_interfaccia_properties_da_controdamodificare(DevIndex, False)
                                                     ' DampedMachineAnalog also reloads its correction
@@ -327,23 +327,23 @@ Partial Public Class frmProperties
 
                                                         Dim nomeale As String
 
-                                                        If Not AppContext.AppContext.ListElaboratori(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
+                                                        If Not AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
                                                             ' This is the same "*N" form that is parsed above on
                                                             ' the next click. Str(12) gives " 12" with a leading
                                                             ' sign space, and Trim removes it, so the result is
                                                             ' "*12".
-                                                            nomeale = "*" & Trim(Str(AppState.ColumnDefinitions(0).Alignment))
+                                                            nomeale = "*" & Trim(Str(MelriZaCommonModule.ColumnDefinitions(0).Alignment))
                                                         Else
-                                                            nomeale = AppState.ColumnDefinitions(0).Name
+                                                            nomeale = MelriZaCommonModule.ColumnDefinitions(0).Name
                                                         End If
 
                                                         FormController.ActiveControl.CustomTitle = nomeale
 
-                                                        If AppContext.AppContext.ListElaboratori(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
+                                                        If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
                                                             ' On ElfOriented devices the selected Offset becomes
                                                             ' the custom size for the current IsGridVisible
                                                             ' state.
-                                                            FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(AppState.IsGridVisible) = AppState.ColumnDefinitions(0).Offset
+                                                            FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = MelriZaCommonModule.ColumnDefinitions(0).Offset
                                                         End If
 
                                                         Aggiorna_interfaccia_properties_da_controdamodificare(DevIndex, False)
@@ -355,43 +355,43 @@ Partial Public Class frmProperties
 
                                         ' Row 0 always shows the device base file name without its
                                         ' extension.
-                                        _mainGrid.Rows(0).Cells(ValoreColonna).Value = IO.Path.GetFileNameWithoutExtension(FormController.ActiveControl.DbMisBase_get())
+                                        _mainGrid.Rows(0).Cells(_valueColumn).Value = IO.Path.GetFileNameWithoutExtension(FormController.ActiveControl.DbMisBase_get())
 
-                                        If AppState.CurrentConfig.AddressType Then
+                                        If MelriZaCommonModule.CurrentConfig.AddressType Then
                                             ' Custom address and size or custom title
                                             If Riga = 3 Then
                                                 ' Value and Tag both hold the title, so the next row
                                                 ' 3 click reads the same text.
-                                                _mainGrid.Rows(3).Cells(ValoreColonna).Value = FormController.ActiveControl.CustomTitle
-                                                _mainGrid.Rows(3).Cells(ValoreColonna).Tag = FormController.ActiveControl.CustomTitle
+                                                _mainGrid.Rows(3).Cells(_valueColumn).Value = FormController.ActiveControl.CustomTitle
+                                                _mainGrid.Rows(3).Cells(_valueColumn).Tag = FormController.ActiveControl.CustomTitle
                                             Else
 
                                                 Dim PostFixThing As String = ""
 
-                                                If Not AppContext.AppContext.ListElaboratori(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
+                                                If Not AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
                                                     ' Non-ElfOriented devices show the index after the
                                                     ' name, for example "NAME [12]". The Tag keeps only
                                                     ' the name, without the suffix.
                                                     PostFixThing = " [" & Trim(Str(FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex)) & "]"
                                                 End If
 
-                                                _mainGrid.Rows(1).Cells(ValoreColonna).Value = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName & PostFixThing
-                                                _mainGrid.Rows(1).Cells(ValoreColonna).Tag = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
+                                                _mainGrid.Rows(1).Cells(_valueColumn).Value = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName & PostFixThing
+                                                _mainGrid.Rows(1).Cells(_valueColumn).Tag = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
 
                                             End If
                                         End If
 
                                         ' These three steps run only after a detected change.
-                                        AppState.ItemControllers(DevIndex).SalvaOst(True)
-                                        AppState.ItemControllers(DevIndex).RivisualizzaDisposizione(1, False)
+                                        MelriZaCommonModule.ItemControllers(DevIndex).SalvaOst(True)
+                                        MelriZaCommonModule.ItemControllers(DevIndex).RivisualizzaDisposizione(1, False)
                                         Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
 
                                     End If
 
                                     ' Cleared on every path, whether or not the dialog changed
                                     ' anything.
-                                    AppState.CurrentConfig.PendingPath = ""
-                                    AppState.CurrentConfig.OSTVersion = 0
+                                    MelriZaCommonModule.CurrentConfig.PendingPath = ""
+                                    MelriZaCommonModule.CurrentConfig.OSTVersion = 0
 
                             End Select
 
@@ -401,15 +401,15 @@ Partial Public Class frmProperties
                                     ' The Tag of row 1 holds the Font object itself, while the
                                     ' Value holds its text form, which is updated only when the
                                     ' user confirms.
-                                    GetFontDialog().Font = _appearanceGrid.Rows(1).Cells(ValoreColonna).Tag
+                                    GetFontDialog().Font = _appearanceGrid.Rows(1).Cells(_valueColumn).Tag
                                     GetFontDialog().FontMustExist = True
 
                                     Dim myfroz As Boolean = AppContext.AppContext.Frozen
                                     AppContext.AppContext.Frozen = True
                                     If GetFontDialog().ShowDialog(Me) = DialogResult.OK Then
                                         FormController.ColumnVisibility(1) = False
-                                        _appearanceGrid.Rows(1).Cells(ValoreColonna).Tag = GetFontDialog().Font
-                                        _appearanceGrid.Rows(1).Cells(ValoreColonna).Value = FontModule.StringaFonte(GetFontDialog().Font)
+                                        _appearanceGrid.Rows(1).Cells(_valueColumn).Tag = GetFontDialog().Font
+                                        _appearanceGrid.Rows(1).Cells(_valueColumn).Value = FontModule.StringaFonte(GetFontDialog().Font)
                                         Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
                                     End If
                                     AppContext.AppContext.Frozen = myfroz
@@ -421,7 +421,7 @@ Partial Public Class frmProperties
                                         ' The dialog opens on the colour currently shown in the
                                         ' cell. The cell back colour is the stored value that the
                                         ' control is updated from.
-                                        GetColorDialog().Color = _appearanceGrid.Rows(3).Cells(ValoreColonna).Style.BackColor
+                                        GetColorDialog().Color = _appearanceGrid.Rows(3).Cells(_valueColumn).Style.BackColor
                                         GetColorDialog().SolidColorOnly = True
 
                                         Dim myfroz As Boolean = AppContext.AppContext.Frozen
@@ -429,7 +429,7 @@ Partial Public Class frmProperties
 
                                         If GetColorDialog().ShowDialog(Me) = DialogResult.OK Then
                                             FormController.ColumnVisibility(3) = False
-                                            _appearanceGrid.Rows(3).Cells(ValoreColonna).Style.BackColor = GetColorDialog().Color
+                                            _appearanceGrid.Rows(3).Cells(_valueColumn).Style.BackColor = GetColorDialog().Color
                                             Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
                                         End If
 
@@ -439,7 +439,7 @@ Partial Public Class frmProperties
 
                                 Case 5
                                     If Not FormController.ActiveControl.AlignToDB Then
-                                        GetColorDialog().Color = _appearanceGrid.Rows(5).Cells(ValoreColonna).Style.BackColor
+                                        GetColorDialog().Color = _appearanceGrid.Rows(5).Cells(_valueColumn).Style.BackColor
                                         GetColorDialog().SolidColorOnly = True
 
                                         Dim myfroz As Boolean = AppContext.AppContext.Frozen
@@ -447,7 +447,7 @@ Partial Public Class frmProperties
 
                                         If GetColorDialog().ShowDialog(Me) = DialogResult.OK Then
                                             FormController.ColumnVisibility(5) = False
-                                            _appearanceGrid.Rows(5).Cells(ValoreColonna).Style.BackColor = GetColorDialog().Color
+                                            _appearanceGrid.Rows(5).Cells(_valueColumn).Style.BackColor = GetColorDialog().Color
                                             Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
                                         End If
                                         AppContext.AppContext.Frozen = myfroz
@@ -456,14 +456,14 @@ Partial Public Class frmProperties
 
                                 Case 7
                                     If Not FormController.ActiveControl.AlignToDB Then
-                                        GetColorDialog().Color = _appearanceGrid.Rows(7).Cells(ValoreColonna).Style.BackColor
+                                        GetColorDialog().Color = _appearanceGrid.Rows(7).Cells(_valueColumn).Style.BackColor
                                         GetColorDialog().SolidColorOnly = True
 
                                         Dim myfroz As Boolean = AppContext.AppContext.Frozen
                                         AppContext.AppContext.Frozen = True
                                         If GetColorDialog().ShowDialog(Me) = DialogResult.OK Then
                                             FormController.ColumnVisibility(7) = False
-                                            _appearanceGrid.Rows(7).Cells(ValoreColonna).Style.BackColor = GetColorDialog().Color
+                                            _appearanceGrid.Rows(7).Cells(_valueColumn).Style.BackColor = GetColorDialog().Color
                                             Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
                                         End If
                                         AppContext.AppContext.Frozen = myfroz
@@ -471,14 +471,14 @@ Partial Public Class frmProperties
 
                                 Case 9
                                     If Not FormController.ActiveControl.AlignToDB Then
-                                        GetColorDialog().Color = _appearanceGrid.Rows(9).Cells(ValoreColonna).Style.BackColor
+                                        GetColorDialog().Color = _appearanceGrid.Rows(9).Cells(_valueColumn).Style.BackColor
                                         GetColorDialog().SolidColorOnly = True
 
                                         Dim myfroz As Boolean = AppContext.AppContext.Frozen
                                         AppContext.AppContext.Frozen = True
                                         If GetColorDialog().ShowDialog(Me) = DialogResult.OK Then
                                             FormController.ColumnVisibility(9) = False
-                                            _appearanceGrid.Rows(9).Cells(ValoreColonna).Style.BackColor = GetColorDialog().Color
+                                            _appearanceGrid.Rows(9).Cells(_valueColumn).Style.BackColor = GetColorDialog().Color
                                             Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
                                         End If
                                         AppContext.AppContext.Frozen = myfroz
@@ -501,7 +501,7 @@ Partial Public Class frmProperties
 
                                         ' The dialog title suffix has the form " (database name,
                                         ' factory name)".
-                                        testodelform = " (" & System.IO.Path.GetFileNameWithoutExtension(AppState.FormStates(CalibrationTools.GetActiveWindowIndex()).DatabaseName) & ", " & FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName & ")"
+                                        testodelform = " (" & System.IO.Path.GetFileNameWithoutExtension(MelriZaCommonModule.FormStates(CalibrationTools.GetActiveWindowIndex()).DatabaseName) & ", " & FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName & ")"
 
                                         Dim AltrofrmDescriptorType As New frmDescriptorType(testodelform, 1)
 
@@ -518,11 +518,11 @@ Partial Public Class frmProperties
 
                                         ' The picker is shown only if the device XML loads into
                                         ' its DataSet.
-                                        If AppContext.AppContext.DeviceCatalog.MyReadXML_device_MACRO(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteInterface, AppContext.AppContext.AlterDeviceMode, AltrofrmDescriptorType.MyDb, FormController.ActiveControl.DbMisCompleto_get(), False, 0, False, False, 0, 0, True, False, False, False) Then
+                                        If AppContext.AppContext.DeviceCatalog.MyReadXML_device_MACRO(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, AltrofrmDescriptorType.MyDb, FormController.ActiveControl.DbMisCompleto_get(), False, 0, False, False, 0, 0, True, False, False, False) Then
 
                                             If AltrofrmDescriptorType.ShowDialog(Me) = DialogResult.OK Then
 
-                                                PotGrid.Rows(12).Cells(ValoreColonna).Value = AltrofrmDescriptorType.DescriptorName
+                                                PotGrid.Rows(12).Cells(_valueColumn).Value = AltrofrmDescriptorType.DescriptorName
 
                                                 Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
                                                 ' A new descriptor changes the correction settings,
@@ -568,7 +568,7 @@ Partial Public Class frmProperties
                                         ' The hue is stored on the control first, and the cell
                                         ' then shows the stored value.
                                         FormController.ActiveControl.CommandHue = fchrom.Hue
-                                        PulsantiGrid.Rows(6).Cells(ValoreColonna).Value = FormController.ActiveControl.CommandHue
+                                        PulsantiGrid.Rows(6).Cells(_valueColumn).Value = FormController.ActiveControl.CommandHue
                                         Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
                                     End If
                                     AppContext.AppContext.Frozen = oldfroz

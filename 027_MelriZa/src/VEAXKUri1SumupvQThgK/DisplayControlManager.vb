@@ -12,14 +12,13 @@ Imports W7kHE9rWcbWLx9JQ3mTM
 Imports woA5lnrLJgb8DW7wwbYh
 
 Namespace VEAXKUri1SumupvQThgK
-Partial Friend Class DisplayControlManager
+Partial Friend Class DisplayController
 
     ''' <summary>
     ''' Keyed by each CtrlWinClass's MyKeyInCollection and holding measure, LED, gauge,
     ''' potentiometer and memory dump wrappers together. Visual Basic Collection string keys ignore
     ''' case. Indexing with a missing key throws, and so does a cast to the wrong wrapper type.
     ''' </summary>
-    Public ControlsByKey As Collection
 
 #Region "Comandi"
 
@@ -335,7 +334,7 @@ Partial Friend Class DisplayControlManager
     End Function
 
     Public Sub MeasureText(ByVal iFont As Font, ByVal s As String, ByRef iWidth As Integer, ByRef iHeight As Integer)
-        Dim ResultingSize As System.Drawing.SizeF = MessageBoxHelper.MeasureTextSize(gLW5RSrSGkRMrniuSOLR.AppContext.DrawingSurface, s, iFont)
+        Dim ResultingSize As System.Drawing.SizeF = MessageBoxHelper.MeasureTextSize(AppContext.AppContext.DrawingSurface, s, iFont)
 
         ' The implicit conversion to Integer rounds to nearest, with ties to even. For example,
         ' 12.5 gives 12 and 13.5 gives 14.
@@ -354,7 +353,7 @@ Partial Friend Class DisplayControlManager
                 ' column width times (MinOfInt of DisplayMode and the column count, minus 1), plus
                 ' 17. For example, 40 + 60 + 50 × (3 − 1) + 17 = 217 with DisplayMode 3 and four
                 ' columns.
-                Return (ECTPOT.MySideGrid.RowHeadersWidth + ECTPOT.MySideGrid.Columns(0).Width + ECTPOT.MySideGrid.Columns(ECTPOT.MySideGrid.Columns.Count - 1).Width * (MinOfInt(DisplaySettings.DisplayMode, ECTPOT.MySideGrid.Columns.Count) - 1)) + 17
+                Return (ECTPOT.MySideGrid.RowHeadersWidth + ECTPOT.MySideGrid.Columns(0).Width + ECTPOT.MySideGrid.Columns(ECTPOT.MySideGrid.Columns.Count - 1).Width * (MinOfInt(MelriZaCommonModule.DisplayMode, ECTPOT.MySideGrid.Columns.Count) - 1)) + 17
 
             ' Nothing converts to 0 for Integer, so non-potentiometer types get 0.
             Case Else : Return Nothing
@@ -468,10 +467,10 @@ Partial Friend Class DisplayControlManager
         ' An empty string is returned both when the key is unknown and when no tooltip is set.
         If MustChange Then
             'Tooltip già settato
-            If AppGateway.Forms.frmMDI.MdiSuperTooltip.GetSuperTooltip(TheControl) Is Nothing Then
+            If My.Forms.frmMDI.MdiSuperTooltip.GetSuperTooltip(TheControl) Is Nothing Then
                 Return ""
             Else
-                Return AppGateway.Forms.frmMDI.MdiSuperTooltip.GetSuperTooltip(TheControl).BodyText
+                Return My.Forms.frmMDI.MdiSuperTooltip.GetSuperTooltip(TheControl).BodyText
             End If
         End If
         Return ""
@@ -493,7 +492,7 @@ Partial Friend Class DisplayControlManager
             texttooltip = New SuperTooltipInfo()
             texttooltip.Color = eTooltipColor.System
 
-            f = New Font(AppGateway.Forms.frmMDI.Font, FontStyle.Regular)
+            f = New Font(My.Forms.frmMDI.Font, FontStyle.Regular)
 
             ' The bitmap exists only to give a Graphics surface for measuring. It is disposed
             ' together with the font right after use.
@@ -517,7 +516,7 @@ Partial Friend Class DisplayControlManager
             texttooltip.CustomSize = New Size(CInt(sz.Width) + 4, CInt(sz.Height) + 4)
 
             texttooltip.BodyText = ByVal_s
-            AppGateway.Forms.frmMDI.MdiSuperTooltip.SetSuperTooltip(ca, texttooltip)
+            My.Forms.frmMDI.MdiSuperTooltip.SetSuperTooltip(ca, texttooltip)
 
             For Each c In ca.Controls
                 ' Each child gets its own SuperTooltipInfo, built from a fresh measurement.
@@ -526,7 +525,7 @@ Partial Friend Class DisplayControlManager
         Else
 
             'Annullo il Tooltip: devo annullare il testo di tooltip ricorsivamente all'interno dei figli
-            AppGateway.Forms.frmMDI.MdiSuperTooltip.SetSuperTooltip(ca, Nothing)
+            My.Forms.frmMDI.MdiSuperTooltip.SetSuperTooltip(ca, Nothing)
             For Each c In ca.Controls
                 ApplyTooltipRecursive(c, ByVal_s)
             Next c
@@ -669,7 +668,7 @@ Partial Friend Class DisplayControlManager
 
     Public Function GetMinLimit(ByVal ByVal_NUCLEOBaseClass As CtrlWinClass) As Double
         ' The byte count always comes from the first device, Devices(0).
-        Dim nbytes As Integer = gLW5RSrSGkRMrniuSOLR.AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(ByVal_NUCLEOBaseClass, gLW5RSrSGkRMrniuSOLR.AppContext.Devices(0).ECTCommObj.DevIDVAR(ByVal_NUCLEOBaseClass.DbMisBasePuro_get()).ElfOriented)
+        Dim nbytes As Integer = AppContext.AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(ByVal_NUCLEOBaseClass, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ByVal_NUCLEOBaseClass.DbMisBasePuro_get()).ElfOriented)
         Dim d1 As Double = ByVal_NUCLEOBaseClass.PotLimMinCustom_NOT_scaled
 
         ' For signed, non-float variables, the raw limit is passed by reference with an all-ones
@@ -684,7 +683,7 @@ Partial Friend Class DisplayControlManager
     End Function
 
     Public Function GetMaxLimit(ByVal ByVal_NUCLEOBaseClass As CtrlWinClass) As Double
-        Dim nbytes As Integer = gLW5RSrSGkRMrniuSOLR.AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(ByVal_NUCLEOBaseClass, gLW5RSrSGkRMrniuSOLR.AppContext.Devices(0).ECTCommObj.DevIDVAR(ByVal_NUCLEOBaseClass.DbMisBasePuro_get()).ElfOriented)
+        Dim nbytes As Integer = AppContext.AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(ByVal_NUCLEOBaseClass, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(ByVal_NUCLEOBaseClass.DbMisBasePuro_get()).ElfOriented)
         Dim d2 As Double = ByVal_NUCLEOBaseClass.PotLimMaxCustom_NOT_scaled
 
         ' Unlike GetMinLimit, the conversion here depends only on the signed check and not on

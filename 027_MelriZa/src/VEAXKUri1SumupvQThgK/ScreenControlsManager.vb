@@ -17,15 +17,12 @@ Imports gLW5RSrSGkRMrniuSOLR
 Imports AppAccessors
 
 Namespace VEAXKUri1SumupvQThgK
-Partial Friend Class ScreenControlsManager
+Partial Friend Class DisplayController
 
     ''' <summary>
     ''' ControlsByKey holds display controls keyed by each CtrlWinClass's MyKeyInCollection. The
     ''' typed getters below cast the stored item to the requested type.
     ''' </summary>
-    Public ContentPanel As ScreenContent
-    Public PendingItems As List(Of SelectionEntry)
-    Public ControlsByKey As Collection
 
     Public Sub SetPointerSnapInterval(ByVal ctrl As CtrlWinClass, ByVal interval As Double)
         Dim pot As MelriZa.Controllo_tipo_potenziometro
@@ -135,7 +132,7 @@ Partial Friend Class ScreenControlsManager
         dumpControl = GetMemoryDump(ctrl.MyKeyInCollection, found)
         ' Row and header height scale with the screen font against 96. For example, at 120 the
         ' height is 19 × 1.25 = 23.75, stored as 24.
-        Dim headerSize As Integer = 19 * (FontModule.GetScreenFontSize(AppGateway.Forms.frmMDI) / 96)
+        Dim headerSize As Integer = 19 * (FontModule.GetScreenFontSize(My.Forms.frmMDI) / 96)
 
         Dim indirizzo As ULong = ctrl.VarAddressAndSize.VarSource.FullAddressProperty(VarAddressAndSize.AddressType.Memory).ReadOnlyAddressValue
         Dim dumpGrid As CalneZa.DBDataGridView = dumpControl.MyDump

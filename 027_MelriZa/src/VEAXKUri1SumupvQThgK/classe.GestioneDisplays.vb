@@ -7,20 +7,10 @@ Imports App.KnobControl
 Imports qIvtJsrW8v5l3pMirm7C
 
 Namespace VEAXKUri1SumupvQThgK
-Partial Friend Class GestioneDisplays
+Partial Friend Class DisplayController
 
-    Private _backgroundFolder As String
 
-	Public SpyNumber As Short
-    Public ContentPanel As ScreenContent
-	Public ChildForm As Object
-	Private _fallbackScreen As ScreenContent
-    Public PendingItems As List(Of SelectionEntry)
 
-	Private UndoCollection As Collection
-	Private RedoCollection As Collection
-    Public ControlsByKey As Collection
-	Private LineConfigs() As ColumnSetting
 
     ''' <summary>
     ''' This succeeds only when exactly three controls are selected and they are tipo 2 controls
@@ -40,7 +30,7 @@ Partial Friend Class GestioneDisplays
         green = False
         blue = False
 
-        For Each ctrl1 As CtrlWinClass In ControlCache(SpyNumber).Values
+        For Each ctrl1 As CtrlWinClass In ControlCache(FormIndex).Values
             If ctrl1.Selected Then
                 counter = counter + 1
                 If ctrl1.tipo = 2 Then
@@ -87,7 +77,7 @@ Partial Friend Class GestioneDisplays
     ''' tipo are left untouched, and a channel control that is not selected keeps its value.
     ''' </summary>
     Public Sub ApplyColorToSelected(b As Color)
-        For Each ctrl1 As CtrlWinClass In ControlCache(SpyNumber).Values
+        For Each ctrl1 As CtrlWinClass In ControlCache(FormIndex).Values
             If ctrl1.Selected Then
                 If ctrl1.tipo = 2 Then
                     If ctrl1.CustomAuxiliaryText.ToUpper = "RED" Then
@@ -105,16 +95,16 @@ Partial Friend Class GestioneDisplays
     End Sub
 
     Public Function HasSelection() As Boolean
-        For Each ctrl1 As CtrlWinClass In ControlCache(SpyNumber).Values
+        For Each ctrl1 As CtrlWinClass In ControlCache(FormIndex).Values
             If ctrl1.Selected Then Return True
         Next
         Return False
     End Function
     Public Function CountSelected() As Short
         Dim Count As Short = 0
-        ' This returns 0 when no controls are cached for SpyNumber.
-        If ControlCache.ContainsKey(SpyNumber) Then
-            For Each ctrl1 As CtrlWinClass In ControlCache(SpyNumber).Values
+        ' This returns 0 when no controls are cached for FormIndex.
+        If ControlCache.ContainsKey(FormIndex) Then
+            For Each ctrl1 As CtrlWinClass In ControlCache(FormIndex).Values
                 If ctrl1.Selected Then Count += 1
             Next
         End If
@@ -150,8 +140,8 @@ Partial Friend Class GestioneDisplays
         Do
             ctrl = Nothing
             continua = False
-            For Each x In ControlCache(SpyNumber).Keys
-                ControlCache(SpyNumber).TryGetValue(x, ctrl)
+            For Each x In ControlCache(FormIndex).Keys
+                ControlCache(FormIndex).TryGetValue(x, ctrl)
                 If ctrl.Selected Then
                     continua = True
                     Exit For
@@ -168,11 +158,11 @@ Partial Friend Class GestioneDisplays
         End Sub
     Public Sub ResetState(selectFirst As Boolean)
 
-        RefreshPanelsInfoStrip(SpyNumber)
+        RefreshPanelsInfoStrip(FormIndex)
 
-        CalibrationTools.UpdateCommunicationEnabled(SpyNumber)
+        CalibrationTools.UpdateCommunicationEnabled(FormIndex)
 
-        CalibrationTools.RefreshWindowControls(SpyNumber)
+        CalibrationTools.RefreshWindowControls(FormIndex)
 
         KnobController.HandleKnobLinkState()
 
@@ -208,12 +198,12 @@ Partial Friend Class GestioneDisplays
     ''' </summary>
     Public Sub Undo()
         Dim created As Boolean
-        If FormStates(SpyNumber).OperationIndex > 0 Then
+        If FormStates(FormIndex).OperationIndex > 0 Then
         PrepareOperation()
         Dim ctrlw0 As Control
         ' Str puts a leading space before a positive number, so Trim is needed for the key to
         ' match: operation 3 is read from "3", not " 3".
-        Dim newctrl As CtrlWinClass = CType(CType(UndoCollection(Trim(Str(FormStates(SpyNumber).OperationIndex))), UndoRedoClass).CtrlWinCfg.Clone, CtrlWinClass)
+        Dim newctrl As CtrlWinClass = CType(CType(UndoCollection(Trim(Str(FormStates(FormIndex).OperationIndex))), UndoRedoClass).CtrlWinCfg.Clone, CtrlWinClass)
         newctrl.CalibrazionePassaggio.ECTObjectGUID = "".ToCharArray
         Dim ctrlw1 As Control
         ' An updatable snapshot means the control must exist after this step, and a non-updatable
@@ -228,7 +218,7 @@ Partial Friend Class GestioneDisplays
                 CalibrationTools.RequestCalibrationIfConfigured(newctrl)
                 CalibrationTools.RemoveComponentFromWindow(newctrl)
             End If
-            ControlCache(SpyNumber).Add(newctrl.ID, newctrl)
+            ControlCache(FormIndex).Add(newctrl.ID, newctrl)
             BuildControl(newctrl)
 
             ctrlw1 = New Control
@@ -236,12 +226,12 @@ Partial Friend Class GestioneDisplays
             If created Then
                 ctrlw1.Visible = True
                 CreateOrUpdateControl(False, newctrl, -1, False, True, True)
-                FormStates(SpyNumber).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
+                FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
 
 
                 Select Case newctrl.tipo
                     Case 6
-                        KnobController.ApplyKnobRange(SpyNumber, newctrl)
+                        KnobController.ApplyKnobRange(FormIndex, newctrl)
                         ApplyKnobSettings(newctrl)
                 End Select
             End If
@@ -254,7 +244,7 @@ Partial Friend Class GestioneDisplays
             End If
 
 
-            FormStates(SpyNumber).OperationIndex = FormStates(SpyNumber).OperationIndex - 1
+            FormStates(FormIndex).OperationIndex = FormStates(FormIndex).OperationIndex - 1
             UpdateUndoRedoMenu()
             ResetState(False)
 
@@ -274,11 +264,11 @@ Partial Friend Class GestioneDisplays
     Public Sub Redo()
         Dim created As Boolean
         ' Nothing happens once OperationIndex has reached OperationCounter.
-        If FormStates(SpyNumber).OperationIndex < FormStates(SpyNumber).OperationCounter Then
+        If FormStates(FormIndex).OperationIndex < FormStates(FormIndex).OperationCounter Then
         PrepareOperation()
-        FormStates(SpyNumber).OperationIndex = FormStates(SpyNumber).OperationIndex + 1
+        FormStates(FormIndex).OperationIndex = FormStates(FormIndex).OperationIndex + 1
         Dim ctrlw0 As Control
-        Dim newctrl As CtrlWinClass = CType(CType(RedoCollection(Trim(Str(FormStates(SpyNumber).OperationIndex))), UndoRedoClass).CtrlWinCfg.Clone, CtrlWinClass)
+        Dim newctrl As CtrlWinClass = CType(CType(RedoCollection(Trim(Str(FormStates(FormIndex).OperationIndex))), UndoRedoClass).CtrlWinCfg.Clone, CtrlWinClass)
         newctrl.CalibrazionePassaggio.ECTObjectGUID = "".ToCharArray
         Dim ctrlw1 As Control
         If newctrl.CtrlAggiornabile Then
@@ -289,7 +279,7 @@ Partial Friend Class GestioneDisplays
                 CalibrationTools.RequestCalibrationIfConfigured(newctrl)
                 CalibrationTools.RemoveComponentFromWindow(newctrl)
             End If
-            ControlCache(SpyNumber).Add(newctrl.ID, newctrl)
+            ControlCache(FormIndex).Add(newctrl.ID, newctrl)
             BuildControl(newctrl)
 
             ctrlw1 = New Control
@@ -297,12 +287,12 @@ Partial Friend Class GestioneDisplays
             If created Then
                 ctrlw1.Visible = True
                 CreateOrUpdateControl(True, newctrl, -1, False, True, True)
-                FormStates(SpyNumber).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
+                FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
 
 
                 Select Case newctrl.tipo
                     Case 6
-                        KnobController.ApplyKnobRange(SpyNumber, newctrl)
+                        KnobController.ApplyKnobRange(FormIndex, newctrl)
                         ApplyKnobSettings(newctrl)
                 End Select
             End If
@@ -330,7 +320,7 @@ Partial Friend Class GestioneDisplays
         ' An item stays visible only while some updatable control shows that measure.
         For i = 1 To UBound(LineConfigs)
             found = False
-            For Each ctrl In ControlCache(SpyNumber).Values
+            For Each ctrl In ControlCache(FormIndex).Values
                 If ctrl.CtrlAggiornabile Then
                     If ctrl.DbMisBasePuro_get = LineConfigs(i).MeasureName Then
                         found = True
@@ -350,7 +340,7 @@ Partial Friend Class GestioneDisplays
 
         ' If several entries share a measure name, a control keeps the highest matching index.
         For i = 1 To UBound(LineConfigs)
-            For Each ctrl In ControlCache(SpyNumber).Values
+            For Each ctrl In ControlCache(FormIndex).Values
                 If ctrl.CtrlAggiornabile Then
                     If ctrl.DbMisBasePuro_get = LineConfigs(i).MeasureName Then
                         ctrl.CommIdListIndex = i
@@ -374,10 +364,10 @@ Partial Friend Class GestioneDisplays
         ' compared with the placement saved in the database file. The check is skipped in
         ' diagnostic mode unless the submode is calibration.
         If (Not Modified And (Not isDiagnosticMode Or _
-        (FormStates(SpyNumber).Sottomodalita_comunicazione = _
+        (FormStates(FormIndex).Sottomodalita_comunicazione = _
         DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE))) Then
             Dim RequestHeader As String
-            If FormStates(SpyNumber).Sottomodalita_comunicazione = _
+            If FormStates(FormIndex).Sottomodalita_comunicazione = _
                 DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
                 ' Calibration screens keep their placement in the .CDB file and others in the .WDB
                 ' file, named after DatabaseName under Databasepath.
@@ -386,19 +376,19 @@ Partial Friend Class GestioneDisplays
                 RequestHeader = ".WDB"
             End If
 
-            If CalibrationTools.ReadWindowPlacement(Trim(FormStates(SpyNumber).Databasepath) _
-            + "\" + Trim(FormStates(SpyNumber).DatabaseName) _
+            If CalibrationTools.ReadWindowPlacement(Trim(FormStates(FormIndex).Databasepath) _
+            + "\" + Trim(FormStates(FormIndex).DatabaseName) _
              + RequestHeader, leftPos, topPos, widthVal, heightVal) Then
-                If topPos <> ItemControllers(SpyNumber).GetChildTop() Or _
-                    leftPos <> ItemControllers(SpyNumber).GetChildLeft() Or _
-                    heightVal <> ItemControllers(SpyNumber).GetChildHeight() Or _
-                    widthVal <> ItemControllers(SpyNumber).GetChildWidth() _
+                If topPos <> ItemControllers(FormIndex).GetChildTop() Or _
+                    leftPos <> ItemControllers(FormIndex).GetChildLeft() Or _
+                    heightVal <> ItemControllers(FormIndex).GetChildHeight() Or _
+                    widthVal <> ItemControllers(FormIndex).GetChildWidth() _
                     Then
                     ' In calibration the new placement is saved at once without asking; otherwise
                     ' Modified is set so the prompt below is shown.
-                    If FormStates(SpyNumber).Sottomodalita_comunicazione = _
+                    If FormStates(FormIndex).Sottomodalita_comunicazione = _
                         DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
-                        CalibrationTools.OpenOrSaveDatabase(SpyNumber, False, False)
+                        CalibrationTools.OpenOrSaveDatabase(FormIndex, False, False)
                     Else
                         Modified = True
                     End If
@@ -409,7 +399,7 @@ Partial Friend Class GestioneDisplays
         End If
 
         ' A frozen screen is never prompted for or saved here.
-        If Modified And Not FormStates(SpyNumber).Frozen Then
+        If Modified And Not FormStates(FormIndex).Frozen Then
             Dim options As MsgBoxStyle
             ' Cancel is offered only when neither CalibrationTools.IsVisibleState nor a fallback
             ' screen is set. With Yes/No, cancelled always stays False.
@@ -423,7 +413,7 @@ Partial Friend Class GestioneDisplays
             ' carries the background folder in brackets for the message.
             Dim objrepname(-1) As String
             If Not ChildForm Is Nothing Then
-                If Not CalibrationData.ActiveWindowProvider.IsLoadedDisplayResidentInDbInternal Then
+                If Not ActiveWindowProvider.IsLoadedDisplayResidentInDbInternal Then
                     ReDim objrepname(0)
                     objrepname(0) = " (" & _backgroundFolder & ")"
                 Else
@@ -437,9 +427,9 @@ Partial Friend Class GestioneDisplays
                 End If
             End If
 
-            risultato = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.SaveChangesMessage, AppContext.AppContext.SaveChangesTitle, AppContext.AppContext.SaveChangesIcon, OperatorName, options, 9, objrepname)
+            risultato = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, options, 9, objrepname)
             If risultato = MsgBoxResult.Yes Then
-                CalibrationTools.OpenOrSaveDatabase(SpyNumber, False, False)
+                CalibrationTools.OpenOrSaveDatabase(FormIndex, False, False)
 
             End If
 

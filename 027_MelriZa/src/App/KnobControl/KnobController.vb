@@ -101,7 +101,7 @@ Module KnobController
                 KnobHost.StartConnection()
             Else
                 ' Str puts a leading space on positive numbers, hence Trim. Index 0 gives "COM1".
-                Dim stringaPorta As String = "COM" & Trim(Str(ComPortIndex + 1))
+                Dim stringaPorta As String = "COM" & Trim(Str(MelriZaCommonModule.ComPort + 1))
 
                 If My.Computer.Ports.SerialPortNames.Contains(stringaPorta) Then
 
@@ -114,8 +114,8 @@ Module KnobController
                         End If
                     End If
 
-                    ' BorderWidth 1 selects 19200 baud, and any other value selects 9600.
-                    Select Case BorderWidth
+                    ' The baud rate chosen in frmSetCom (MelriZaCommonModule.BaudRate): 1 selects 19200 baud, and any other value selects 9600.
+                    Select Case MelriZaCommonModule.BaudRate
                         Case 0
                             RicercaComm.BaudRate = 9600
                         Case 1
@@ -198,7 +198,7 @@ ErrorHandler:
 
                 End If
 
-                AppContext.AppContext.MainForm.SBL_COMUNICAZIONE_POT.Text = "COM:" & Trim(Str(ComPortIndex + 1)) & " (" & pot & ")"
+                AppContext.AppContext.MainForm.SBL_COMUNICAZIONE_POT.Text = "COM:" & Trim(Str(MelriZaCommonModule.ComPort + 1)) & " (" & pot & ")"
 
             End If
             AppContext.AppContext.MainForm.SBL_COMUNICAZIONE_POT.Visible = True
@@ -376,7 +376,7 @@ ErrorHandler:
 
                         Dim noParams() As String = {}
                         ' Opening failed, so the user is told and the link stays down.
-                        Dim risposta As MsgBoxResult = DialogService.MessageBoxHelper.Messaggio(AppContext.AppContext.DataPath, AppContext.AppContext.LanguageCode, AppContext.AppContext.MessageTable, OperatorName, vbOKOnly, 13S, noParams)
+                        Dim risposta As MsgBoxResult = DialogService.MessageBoxHelper.Messaggio(AppContext.AppContext.DataPath, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, vbOKOnly, 13S, noParams)
                         IsConnected = False
                     End If
 
@@ -1166,8 +1166,8 @@ ErrorHandler:
 
         End If
 
-        If AppContext.AppContext.MainForm.GetKnobPort().PortName <> "COM" & Trim(Str(ComPortIndex + 1)) Then
-            AppContext.AppContext.MainForm.GetKnobPort().PortName = "COM" & Trim(Str(ComPortIndex + 1))
+        If AppContext.AppContext.MainForm.GetKnobPort().PortName <> "COM" & Trim(Str(MelriZaCommonModule.ComPort + 1)) Then
+            AppContext.AppContext.MainForm.GetKnobPort().PortName = "COM" & Trim(Str(MelriZaCommonModule.ComPort + 1))
         End If
 
     End Sub

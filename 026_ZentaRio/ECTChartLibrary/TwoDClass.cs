@@ -1,4 +1,4 @@
-// Stand-in for the maker's chart library (ECTChartLibrary, not among the suite's parts): its 2D export, written from
+// The suite's chart library ECTChartLibrary (no part holds it): its 2D export, written from
 // the one caller (the chart's export to 2D format). It writes the exported channels as a plain table, one row a sample:
 // time, then each channel's value, under a header row of channel names and one of units.
 using System;
