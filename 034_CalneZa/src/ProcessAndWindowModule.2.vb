@@ -54,7 +54,17 @@ Partial Public Module ProcessAndWindowModule
     End Function
 
     ''' <summary>
-<<<<<<< HEAD
+    ''' A program's path as this system starts it: the "\" of the Windows paths the callers build
+    ''' (e.g. ".\Bin\X.exe" from a relative data folder) turned into this system's separator, made
+    ''' absolute, since Mono's runtime opens neither a "\" path nor starts a relative one. A bare
+    ''' program name stays as it is, for the system to find.
+    ''' </summary>
+    Public Function LocalProgramPath(ByVal FileName As String) As String
+        If Not FileName.Contains("\") AndAlso Not FileName.Contains("/") Then Return FileName
+        Return System.IO.Path.GetFullPath(FileName.Replace("\"c, System.IO.Path.DirectorySeparatorChar))
+    End Function
+
+    ''' <summary>
     ''' The name of the program the process runs. Under Mono every managed program's process is
     ''' named after the runtime (mono-sgen); its program is the .exe on its command line.
     ''' </summary>
@@ -71,16 +81,6 @@ Partial Public Module ProcessAndWindowModule
         Catch ex As Exception
         End Try
         Return name
-=======
-    ''' A program's path as this system starts it: the "\" of the Windows paths the callers build
-    ''' (e.g. ".\Bin\X.exe" from a relative data folder) turned into this system's separator, made
-    ''' absolute, since Mono's runtime opens neither a "\" path nor starts a relative one. A bare
-    ''' program name stays as it is, for the system to find.
-    ''' </summary>
-    Public Function LocalProgramPath(ByVal FileName As String) As String
-        If Not FileName.Contains("\") AndAlso Not FileName.Contains("/") Then Return FileName
-        Return System.IO.Path.GetFullPath(FileName.Replace("\"c, System.IO.Path.DirectorySeparatorChar))
->>>>>>> main
     End Function
 
 End Module
