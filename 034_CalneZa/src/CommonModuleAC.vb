@@ -254,4 +254,9 @@ Public Module CommonModuleAC
         Dim ParolaMode As Boolean
     End Structure
 
+    ''' <summary>RiduciRigheInBaseACase2 for the rows a DataView found.</summary>
+    Public Sub RiduciRigheInBaseACase2(ByRef rows As DataRowView(), ByVal columnName As String, ByVal value As String, ByVal caseSensitive As Boolean)
+        If rows Is Nothing OrElse Not caseSensitive Then Exit Sub
+        rows = rows.Where(Function(r) String.Equals(CStr(r(columnName)), value, StringComparison.Ordinal)).ToArray()
+    End Sub
 End Module

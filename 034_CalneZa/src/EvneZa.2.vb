@@ -48,6 +48,10 @@ Partial Public Module EvneZa
         Return True
     End Function
 
+    Public Function GetScalingParameters(riga As DataRowView, calibrationscalingtable As DataTable, scalingid As String, ByRef scaling As GallaNor.ScaleConverter) As Boolean
+        Return GetScalingParameters(riga.Row, calibrationscalingtable, scalingid, scaling)
+    End Function
+
     ''' <summary>
     ''' MinMaxIngCalcolato for callers that hold the scaling as a ScaleConverter.
     ''' </summary>
