@@ -662,7 +662,7 @@ Partial Friend Class DisplayController
                             ' is moved to the device's scaled value instead.
                             If (EditFreedomTextBox.Visible = False) Then
                                 If Not (EditFreedomSlider Is Nothing) Then
-                                    EditFreedomSlider.SetSlidingFreedomValueDouble(CtrlMsg.Dato_ING_Scaled)
+                                    EditFreedomSlider.SetSlidingFreedomValueDouble(CtrlMsg, CtrlMsg.Dato_ING_Scaled)
                                 End If
                             End If
                         End If

@@ -458,7 +458,7 @@ Partial Friend Class DisplayController
             Dim selectCtrlData As Controllo_SliderDouble = EditorsByKey.Item(co.MyKeyInCollection).EditFreedomSlider
             ' A hidden slider is not updated and keeps its old value.
             If selectCtrlData.Visible Then
-                selectCtrlData.SetSlidingFreedomValueDouble(valueDouble)
+                selectCtrlData.SetSlidingFreedomValueDouble(co, valueDouble)
 
             End If
 

@@ -201,7 +201,7 @@ Partial Friend Class DisplayController
                 If slider IsNot Nothing Then
 
                     ' Keeps the slider in step with the value just parsed.
-                    slider.SetSlidingFreedomValueDouble(ValTollerante_EsaDecSeparatori(hexValue))
+                    slider.SetSlidingFreedomValueDouble(ctrl, ValTollerante_EsaDecSeparatori(hexValue))
                 End If
             End If
 
@@ -503,7 +503,7 @@ Partial Friend Class DisplayController
                 If ctrl.DtbELFVarType = 3 Then
 
                     ' The extra range check runs only when each conversion type is signed or 0.
-                    If (IsSigned(ctrl.DtbConversionANDType) Or ctrl.DtbConversionANDType = 0) And (IsSigned(ctrl.CustomConversionANDType) Or ctrl.CustomConversionANDType = 0) Then 'o entrambi con segno o entrambi senza
+                    If (EvneZa.IsSigned(ctrl.DtbConversionANDType) Or ctrl.DtbConversionANDType = 0) And (EvneZa.IsSigned(ctrl.CustomConversionANDType) Or ctrl.CustomConversionANDType = 0) Then 'o entrambi con segno o entrambi senza
                         Dim myuj As Double = 0
                         Try
                             ' If parsing throws, myuj stays 0 and that 0 is what gets
@@ -526,11 +526,11 @@ Partial Friend Class DisplayController
                         hexValue = CalneZa.StringModule.NUM_to_STRINGA_formato(ctrl.Dato_ING_Scaled, ctrl.CustomFormat)
                     End If
                 Else 'controllo con i valori limite
-                    If (IsSigned(ctrl.DtbConversionANDType) Or ctrl.DtbConversionANDType = 0) And (IsSigned(ctrl.CustomConversionANDType) Or ctrl.CustomConversionANDType = 0) Then 'o entrambi con segno o entrambi senza
+                    If (EvneZa.IsSigned(ctrl.DtbConversionANDType) Or ctrl.DtbConversionANDType = 0) And (EvneZa.IsSigned(ctrl.CustomConversionANDType) Or ctrl.CustomConversionANDType = 0) Then 'o entrambi con segno o entrambi senza
                         ' Decodes the hex back through the scaling, using the database signedness,
                         ' so the limits are checked on what the device would read.
                         Dim myuj2 As ULong = StringModule.ValEsa(formatted)
-                        Dim mytmpdouble As Double = ctrl.CustomScaling.Bintoing_X(myuj2, ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), IsSigned(ctrl.DtbConversionANDType))
+                        Dim mytmpdouble As Double = ctrl.CustomScaling.Bintoing_X(myuj2, ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible), EvneZa.IsSigned(ctrl.DtbConversionANDType))
 
                         If mytmpdouble < ctrl.DtbLimMinimum_ING_scaled Or mytmpdouble > ctrl.DtbLimMaximum_ING_scaled Then
                             ' Within one step outside a limit the value is accepted as decoded,

@@ -172,7 +172,7 @@ Partial Friend Class DisplayController
         End If
 
         If Not New_ValueWriter Then
-            If CheckOneTimeAutoCenter Then Freedom_Slider.SetSlidingFreedomValueDouble(MyctrlWin.Dato_ING_Scaled)
+            If CheckOneTimeAutoCenter Then Freedom_Slider.SetSlidingFreedomValueDouble(MyctrlWin, MyctrlWin.Dato_ING_Scaled)
         Else
 
             Freedom_Slider.Name = "Slif" & MyctrlWin.MyKeyInCollection
@@ -190,7 +190,7 @@ Partial Friend Class DisplayController
 
             ' A new slider is shown only if its range can be set, and its value is set only in
             ' that case.
-            If (Not Freedom_Slider.SetSlidingFreedomMinMaxDouble()) Then Show_sli = False Else Freedom_Slider.SetSlidingFreedomValueDouble(MyctrlWin.Dato_ING_Scaled)
+            If (Not Freedom_Slider.SetSlidingFreedomMinMaxDouble(MyctrlWin)) Then Show_sli = False Else Freedom_Slider.SetSlidingFreedomValueDouble(MyctrlWin, MyctrlWin.Dato_ING_Scaled)
 
         End If
 
