@@ -30,7 +30,7 @@ Namespace My.Resources
         Friend ReadOnly Property Learn_on As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property LoggerStart As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property MsExcel As System.Drawing.Bitmap = Nothing
-        Friend ReadOnly Property Save As System.Drawing.Bitmap = Nothing
+        Friend ReadOnly Property Save As System.IO.Stream = Nothing
         Friend ReadOnly Property allinea_basso As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property allinea_dx As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property arrange_layers_stack As System.Drawing.Bitmap = Nothing

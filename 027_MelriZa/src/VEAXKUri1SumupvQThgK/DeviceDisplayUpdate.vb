@@ -383,7 +383,7 @@ Partial Friend Class DisplayController
         End If
     End Sub
 
-    Private Sub OnSliderReleased(ByVal sender As Object)
+    Private Sub OnSliderReleased(ByVal sender As Object, ByVal e As EventArgs)
         Dim c As Controllo_SliderDouble = CType(CType(sender, Control).Parent, Controllo_SliderDouble)
         ' CInt rounds to the nearest integer and throws OverflowException when the value is
         ' outside the Integer range.
@@ -392,7 +392,7 @@ Partial Friend Class DisplayController
     Public Sub ApplySliderValue(ByVal c As Controllo_SliderDouble, ByVal newValueULONG As Integer)
 
 
-        Dim valueDouble As Double = c.GetSlidingFreedomValueDouble()
+        Dim valueDouble As Double
         Dim Chiavecontrollo As Boolean = False
         ' DisableOtherEditors and PlaceEditorControls run before the key check, so they run even
         ' when the key is not found.
@@ -401,6 +401,7 @@ Partial Friend Class DisplayController
         PlaceEditorControls(co)
 
         If Chiavecontrollo Then
+            valueDouble = c.GetSlidingFreedomValueDouble(co)
 
             If EditorsByKey.ContainsKey(c.ControlKey) Then
                 Dim txtedit As TextBox = EditorsByKey.Item(c.ControlKey).EditFreedomTextBox
