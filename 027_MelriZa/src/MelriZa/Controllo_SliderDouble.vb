@@ -41,13 +41,13 @@ Public Class Controllo_SliderDouble
 
         ' Custom limits are clamped inside the database limits, so a wider custom range never
         ' reaches the slider.
-        If MyMinSD < contro.DtbLimMinimumIng Then
-            MyMinSD = contro.DtbLimMinimumIng
+        If MyMinSD < contro.DtbLimMinimum_ING_scaled Then
+            MyMinSD = contro.DtbLimMinimum_ING_scaled
         End If
 
         'FORCE MIN-MAX
-        If MyMaxSD > contro.DtbLimMaximumIng Then
-            MyMaxSD = contro.DtbLimMaximumIng
+        If MyMaxSD > contro.DtbLimMaximum_ING_scaled Then
+            MyMaxSD = contro.DtbLimMaximum_ING_scaled
         End If
         MyNumRegisters = AppContext.AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(contro, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(contro.DbMisBasePuro_get).ElfOriented)
 
