@@ -165,7 +165,7 @@ Module CalibrationTableTools
                     Else
                         rawValue = rawBytes(1)
                     End If
-                    scaledValue = DialogService.MessageBoxHelper.ScaleRawValue(rawValue, pot.BreakPoint1_ScalingOrFormula, bp1Bytes, pot.BreakPoint1_Signed)
+                    scaledValue = pot.BreakPoint1_ScalingOrFormula.scaling.Bintoing_X(rawValue, bp1Bytes, pot.BreakPoint1_Signed)
 
                     grid.Columns(index).HeaderText = CalneZa.StringModule.FORMATTA_VALORE(scaledValue, pot.BreakPoint1_Format)
                     pot.vettore_visualizzato_let(0, index + 1, rawValue)
@@ -201,7 +201,7 @@ Module CalibrationTableTools
                         Else
                             rawValue = rawBytes(1)
                         End If
-                        scaledValue = DialogService.MessageBoxHelper.ScaleRawValue(rawValue, pot.BreakPoint2_ScalingOrFormula, bp2Bytes, pot.BreakPoint2_Signed)
+                        scaledValue = pot.BreakPoint2_ScalingOrFormula.scaling.Bintoing_X(rawValue, bp2Bytes, pot.BreakPoint2_Signed)
                         grid.Rows(index).HeaderCell.Value = CalneZa.StringModule.FORMATTA_VALORE(scaledValue, pot.BreakPoint2_Format)
                         pot.vettore_visualizzato_let(index + 1, 0, rawValue)
                         index = index + 1
@@ -232,7 +232,7 @@ Module CalibrationTableTools
                 Else
                     rawValue = rawBytes(1)
                 End If
-                bp3Value = DialogService.MessageBoxHelper.ScaleRawValue(rawValue, pot.BreakPoint3_ScalingOrFormula, dataBytes, pot.BreakPoint3_Signed)
+                bp3Value = pot.BreakPoint3_ScalingOrFormula.scaling.Bintoing_X(rawValue, dataBytes, pot.BreakPoint3_Signed)
                 index = 0
 
                 While index < pot.BreakPoint1_Count
@@ -243,7 +243,7 @@ Module CalibrationTableTools
                     Else
                         rawValue = rawBytes(1)
                     End If
-                    scaledValue = DialogService.MessageBoxHelper.ScaleRawValue(rawValue, pot.BreakPoint1_ScalingOrFormula, bp1Bytes, pot.BreakPoint1_Signed)
+                    scaledValue = pot.BreakPoint1_ScalingOrFormula.scaling.Bintoing_X(rawValue, bp1Bytes, pot.BreakPoint1_Signed)
 
                     grid.Columns(index).HeaderText = CalneZa.StringModule.FORMATTA_VALORE(scaledValue, pot.BreakPoint1_Format)
                     pot.vettore_visualizzato_let(0, index + 1, rawValue)
@@ -262,7 +262,7 @@ Module CalibrationTableTools
                         Else
                             rawValue = rawBytes(1)
                         End If
-                        scaledValue = DialogService.MessageBoxHelper.ScaleRawValue(rawValue, pot.BreakPoint2_ScalingOrFormula, bp2Bytes, pot.BreakPoint2_Signed)
+                        scaledValue = pot.BreakPoint2_ScalingOrFormula.scaling.Bintoing_X(rawValue, bp2Bytes, pot.BreakPoint2_Signed)
                         grid.Rows(index).HeaderCell.Value = CalneZa.StringModule.FORMATTA_VALORE(scaledValue, pot.BreakPoint2_Format)
                         pot.vettore_visualizzato_let(index + 1, 0, rawValue)
                         index = index + 1
@@ -279,10 +279,10 @@ Module CalibrationTableTools
             ' Equispaced axes are not stored. Labels run evenly from the scaled value of raw 0 to
             ' raw 255 in Count - 1 steps. Example: a gain-1 scaling with 6 points gives 0, 51,
             ' 102, 153, 204, 255.
-            maxValue = DialogService.MessageBoxHelper.ScaleRawValue(255, pot.BreakPoint1_ScalingOrFormula, 1, pot.BreakPoint1_Signed)
-            range = DialogService.MessageBoxHelper.ScaleRawValue(255, pot.BreakPoint1_ScalingOrFormula, 1, pot.BreakPoint1_Signed) - DialogService.MessageBoxHelper.ScaleRawValue(0, pot.BreakPoint1_ScalingOrFormula, 1, pot.BreakPoint1_Signed)
+            maxValue = pot.BreakPoint1_ScalingOrFormula.scaling.Bintoing_X(255, 1, pot.BreakPoint1_Signed)
+            range = pot.BreakPoint1_ScalingOrFormula.scaling.Bintoing_X(255, 1, pot.BreakPoint1_Signed) - pot.BreakPoint1_ScalingOrFormula.scaling.Bintoing_X(0, 1, pot.BreakPoint1_Signed)
             stepValue = range / (pot.BreakPoint1_Count - 1)
-            scaledValue = DialogService.MessageBoxHelper.ScaleRawValue(0, pot.BreakPoint1_ScalingOrFormula, 1, pot.BreakPoint1_Signed)
+            scaledValue = pot.BreakPoint1_ScalingOrFormula.scaling.Bintoing_X(0, 1, pot.BreakPoint1_Signed)
             For index = 0 To pot.BreakPoint1_Count - 1
                 ' Repeated addition can drift past the top value through rounding, so each label
                 ' is capped at the raw-255 value.
@@ -292,10 +292,10 @@ Module CalibrationTableTools
             Next
 
             If pot.BreakPoint2_Count > 1 Then
-                maxValue = DialogService.MessageBoxHelper.ScaleRawValue(255, pot.BreakPoint2_ScalingOrFormula, 1, pot.BreakPoint2_Signed)
-                range = DialogService.MessageBoxHelper.ScaleRawValue(255, pot.BreakPoint2_ScalingOrFormula, 1, pot.BreakPoint2_Signed) - DialogService.MessageBoxHelper.ScaleRawValue(0, pot.BreakPoint2_ScalingOrFormula, 1, pot.BreakPoint2_Signed)
+                maxValue = pot.BreakPoint2_ScalingOrFormula.scaling.Bintoing_X(255, 1, pot.BreakPoint2_Signed)
+                range = pot.BreakPoint2_ScalingOrFormula.scaling.Bintoing_X(255, 1, pot.BreakPoint2_Signed) - pot.BreakPoint2_ScalingOrFormula.scaling.Bintoing_X(0, 1, pot.BreakPoint2_Signed)
                 stepValue = range / (pot.BreakPoint2_Count - 1)
-                scaledValue = DialogService.MessageBoxHelper.ScaleRawValue(0, pot.BreakPoint2_ScalingOrFormula, 1, pot.BreakPoint2_Signed)
+                scaledValue = pot.BreakPoint2_ScalingOrFormula.scaling.Bintoing_X(0, 1, pot.BreakPoint2_Signed)
                 For index = 0 To pot.BreakPoint2_Count - 1
                     If scaledValue > maxValue Then scaledValue = maxValue
                     grid.Rows(index).HeaderCell.Value = CalneZa.StringModule.FORMATTA_VALORE(scaledValue, pot.BreakPoint2_Format)
@@ -324,7 +324,7 @@ Module CalibrationTableTools
                     rawValue = rawBytes(1)
                 End If
 
-                scaledValue = DialogService.MessageBoxHelper.ScaleRawValue(rawValue, pot.DataRow_Var_ScalingOrFormula, dataBytes, pot.DataRow_Signed)
+                scaledValue = pot.DataRow_Var_ScalingOrFormula.scaling.Bintoing_X(rawValue, dataBytes, pot.DataRow_Signed)
 
                 grid.Rows(rowIndex - 1).Cells(columnIndex - 1).Value = CalneZa.StringModule.FORMATTA_VALORE(scaledValue, pot.DataRow_Var_Format)
 
@@ -1271,7 +1271,7 @@ StoreDone:
                         rawValue = tableBytes(.get_break_3d_byte_inizio(index))
                     End If
 
-                    value = DialogService.MessageBoxHelper.ScaleRawValue(rawValue, pot.BreakPoint3_ScalingOrFormula, .NByteSingleValue, pot.BreakPoint3_Signed)
+                    value = pot.BreakPoint3_ScalingOrFormula.scaling.Bintoing_X(rawValue, .NByteSingleValue, pot.BreakPoint3_Signed)
 
                     .let_break_3d_valore(index, value)
                 End If
