@@ -51,10 +51,11 @@ Module EditorStart
                 Return If(isLocked, IxdeLioSharedEnumsModule.IxdeLioExitCode.DeviceNotFound, IxdeLioSharedEnumsModule.IxdeLioExitCode.Ok)
             End If
             extern_shared_IndiceDevice = editIndex
+            DeviceDataSet = device.DeviceDataSet
             ' EDITOR_WINDOW is defined once the window's files are in IxdeLio2.vbproj (see README).
 #If EDITOR_WINDOW Then
             Application.EnableVisualStyles()
-            Application.Run(New fCLw40Oveky4EmgcmsmN.frmDeviceEditor())
+            Application.Run(fCLw40Oveky4EmgcmsmN.frmDeviceEditor)
 #End If
         End Using
         Return IxdeLioSharedEnumsModule.IxdeLioExitCode.Ok

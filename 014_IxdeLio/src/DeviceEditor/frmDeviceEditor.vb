@@ -149,19 +149,19 @@ Partial Friend Class frmDeviceEditor
         VisualizzaMemoryMapByteModificata_pezzo_di_memoria(True)
 
         ' The grid is rebuilt from the table, so it always mirrors CAN_Id_List in row order.
-        DeviceEditorForm.IDGrid.Rows.Clear()
+        Me.IDGrid.Rows.Clear()
 
         For Each row As DataRow In DeviceDataSet.Tables("CAN_Id_List").Rows
             ' ToEcu App ids entered here are multiples of 8, so the division is exact. For
             ' example, 0x708 = 1800 is shown as "225 (0xE1)".
             Dim New_Kwp1281_XPC As Integer = ValTollerante_EsaDecSeparatori(CStr(row.Item("ToEcu_App_CAN_Id"))) / 8
             Dim messdis As String = CStr(New_Kwp1281_XPC) & " (0x" & Hex(New_Kwp1281_XPC) & ")"
-            Dim RNDX = DeviceEditorForm.IDGrid.Rows.Add(1)
-            DeviceEditorForm.IDGrid.Rows(RNDX).Cells("APP_EFI_ID").Value = messdis
-            DeviceEditorForm.IDGrid.Rows(RNDX).Cells("APP_PC_ECU").Value = row.Item("ToEcu_App_CAN_Id")
-            DeviceEditorForm.IDGrid.Rows(RNDX).Cells("APP_ECU_PC").Value = row.Item("App_CAN_Id")
-            DeviceEditorForm.IDGrid.Rows(RNDX).Cells("KER_PC_ECU").Value = row.Item("ToEcu_Kernel_CAN_Id")
-            DeviceEditorForm.IDGrid.Rows(RNDX).Cells("KER_ECU_PC").Value = row.Item("Kernel_CAN_Id")
+            Dim RNDX = Me.IDGrid.Rows.Add(1)
+            Me.IDGrid.Rows(RNDX).Cells("APP_EFI_ID").Value = messdis
+            Me.IDGrid.Rows(RNDX).Cells("APP_PC_ECU").Value = row.Item("ToEcu_App_CAN_Id")
+            Me.IDGrid.Rows(RNDX).Cells("APP_ECU_PC").Value = row.Item("App_CAN_Id")
+            Me.IDGrid.Rows(RNDX).Cells("KER_PC_ECU").Value = row.Item("ToEcu_Kernel_CAN_Id")
+            Me.IDGrid.Rows(RNDX).Cells("KER_ECU_PC").Value = row.Item("Kernel_CAN_Id")
         Next
 
         RemoveID.Enabled = IDGrid.Rows.Count > 0
@@ -182,7 +182,7 @@ Partial Friend Class frmDeviceEditor
         If val = True Then
             Dim frm As FrmListaStringhePlain = New FrmListaStringhePlain
             Carico_lingua_form(frmDeviceEditor_language_table, frmDeviceEditor_language_col, frm, "frmListaStringhePlain", True)
-            frm.Text = GetMasterString("frmDeviceEditor", "LISTTITLE_MASTER_LANGUAGE", Nothing)
+            frm.Text = GetLangItem("frmDeviceEditor", "LISTTITLE_MASTER_LANGUAGE", Nothing)
             frm.My_CancelVisibility = False
             frm.My_MultiSelectFlag = False
             frm.My_RecordsCount = 0
@@ -209,7 +209,7 @@ Partial Friend Class frmDeviceEditor
             frm.My_ColumnNameToSort = ""
             ReDim frm.My_ColumnNamesToShowInTheVariableList(0 To 0, 0 To 1)
             frm.My_ColumnNamesToShowInTheVariableList(0, 0) = "Language"
-            frm.My_ColumnNamesToShowInTheVariableList(0, 1) = GetMasterString("frmDeviceEditor", "LANGUAGE", Nothing)
+            frm.My_ColumnNamesToShowInTheVariableList(0, 1) = GetLangItem("frmDeviceEditor", "LANGUAGE", Nothing)
 
 
             frm.CaricaValori()
@@ -292,7 +292,7 @@ Partial Friend Class frmDeviceEditor
         End If
 
         ' Keeps the editor checkbox in step with the global setting.
-        DeviceEditorForm.TranslationDisabled.Checked = g_DEF_TRANSLATION_DISABLED
+        Me.TranslationDisabled.Checked = g_DEF_TRANSLATION_DISABLED
 
     End Sub
 

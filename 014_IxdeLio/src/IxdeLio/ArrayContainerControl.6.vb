@@ -34,7 +34,7 @@ Partial Class ArrayContainerControl
 
         Carico_lingua_form(cpL, FILES_LANGUAGE_DEVICE_EDITOR, Me, "frmDeviceEditor", True)
 
-        MainBand.Tooltip = Traduci("frmDeviceEditor", "LABEL_CH_PROPERTYMAINBAND", Nothing)
+        MainBand.Tooltip = GetLangItem("frmDeviceEditor", "LABEL_CH_PROPERTYMAINBAND", Nothing)
 
 
         'Creazione dell'arraybar
@@ -51,52 +51,52 @@ Partial Class ArrayContainerControl
         Dim MainProps As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
         ' These keys are the item ids that come back as itemId in the change handler.
         ' Dictionary.Add throws on a duplicate key, so each id is used once per group.
-        MainProps.Add(0, New ValnoTix.Types.propertyItem("FactoryName", Traduci("frmDeviceEditor", "LABEL_CH_FACTORYNAME", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing))
-        MainProps.Add(30, New ValnoTix.Types.propertyItem("Type", Traduci("frmDeviceEditor", "LABEL_C_TYPE", Nothing), PROPERTYCONTROL_ITEMTYPE.LISTBOX, Nothing, Nothing, TypeNameList))
-        MainProps.Add(1, New ValnoTix.Types.propertyItem("Address", Traduci("frmDeviceEditor", "LABEL_CH_ADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.HEXADECIMAL, Nothing, Nothing, Nothing, False, NOT_USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(0, New ValnoTix.Types.propertyItem("FactoryName", GetLangItem("frmDeviceEditor", "LABEL_CH_FACTORYNAME", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(30, New ValnoTix.Types.propertyItem("Type", GetLangItem("frmDeviceEditor", "LABEL_C_TYPE", Nothing), PROPERTYCONTROL_ITEMTYPE.LISTBOX, Nothing, Nothing, TypeNameList))
+        MainProps.Add(1, New ValnoTix.Types.propertyItem("Address", GetLangItem("frmDeviceEditor", "LABEL_CH_ADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.HEXADECIMAL, Nothing, Nothing, Nothing, False, NOT_USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
         Dim MinV As Double
         Dim MaxV As Double
         ' The offset is bounded from 0 to &H7FFFFFFF (2147483647), the largest positive 32-bit
         ' value.
-        MainProps.Add(3, New ValnoTix.Types.propertyItem("OffsetByte", Traduci("frmDeviceEditor", "LABEL_C_OFFSETBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing, -1, 0, &H7FFFFFFFL))
+        MainProps.Add(3, New ValnoTix.Types.propertyItem("OffsetByte", GetLangItem("frmDeviceEditor", "LABEL_C_OFFSETBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing, -1, 0, &H7FFFFFFFL))
         ' The byte count starts at 1, so a zero-length array falls outside the range.
         MinV = 1
         MaxV = &H7FFFFFFFL
-        MainProps.Add(5, New ValnoTix.Types.propertyItem("NByte", Traduci("frmDeviceEditor", "LABEL_C_NBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing, -1, MinV, MaxV))
-        MainProps.Add(7, New ValnoTix.Types.propertyItem("UseMaxSize", Traduci("frmDeviceEditor", "LABEL_X_USEMAXSIZE", Nothing), PROPERTYCONTROL_ITEMTYPE.BOOL, Nothing, Nothing, Nothing, False, NOT_USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
-        MainProps.Add(8, New ValnoTix.Types.propertyItem("Signed", Traduci("frmDeviceEditor", "LABEL_CH_SIGNED", Nothing), PROPERTYCONTROL_ITEMTYPE.BOOL, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing))
-        MainProps.Add(9, New ValnoTix.Types.propertyItem("Float", Traduci("frmDeviceEditor", "LABEL_CH_FLOAT", Nothing), PROPERTYCONTROL_ITEMTYPE.BOOL, Nothing, Nothing, Nothing, False, NOT_USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
-        MainProps.Add(12, New ValnoTix.Types.propertyItem("NByteSingleValue", Traduci("frmDeviceEditor", "LABEL_C_NBYTESINGLEVALUE", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING, Nothing, Nothing, Nothing, False, True, ArrayBar.EnabledControlForeColor, Nothing))
-        MainProps.Add(10, New ValnoTix.Types.propertyItem("EquiSpaced", Traduci("frmDeviceEditor", "LABEL_C_EQUISPACED", Nothing), PROPERTYCONTROL_ITEMTYPE.BOOL))
+        MainProps.Add(5, New ValnoTix.Types.propertyItem("NByte", GetLangItem("frmDeviceEditor", "LABEL_C_NBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing, -1, MinV, MaxV))
+        MainProps.Add(7, New ValnoTix.Types.propertyItem("UseMaxSize", GetLangItem("frmDeviceEditor", "LABEL_X_USEMAXSIZE", Nothing), PROPERTYCONTROL_ITEMTYPE.BOOL, Nothing, Nothing, Nothing, False, NOT_USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(8, New ValnoTix.Types.propertyItem("Signed", GetLangItem("frmDeviceEditor", "LABEL_CH_SIGNED", Nothing), PROPERTYCONTROL_ITEMTYPE.BOOL, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(9, New ValnoTix.Types.propertyItem("Float", GetLangItem("frmDeviceEditor", "LABEL_CH_FLOAT", Nothing), PROPERTYCONTROL_ITEMTYPE.BOOL, Nothing, Nothing, Nothing, False, NOT_USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(12, New ValnoTix.Types.propertyItem("NByteSingleValue", GetLangItem("frmDeviceEditor", "LABEL_C_NBYTESINGLEVALUE", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING, Nothing, Nothing, Nothing, False, True, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(10, New ValnoTix.Types.propertyItem("EquiSpaced", GetLangItem("frmDeviceEditor", "LABEL_C_EQUISPACED", Nothing), PROPERTYCONTROL_ITEMTYPE.BOOL))
 
-        MainProps.Add(11, New ValnoTix.Types.propertyItem("", Traduci("frmDeviceEditor", "LABEL_C_THEORETICALSIZE", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING, Nothing, Nothing, Nothing, False, True, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(11, New ValnoTix.Types.propertyItem("", GetLangItem("frmDeviceEditor", "LABEL_C_THEORETICALSIZE", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING, Nothing, Nothing, Nothing, False, True, ArrayBar.EnabledControlForeColor, Nothing))
 
         'Name
-        AvailableGroups.Add(0, New ValnoTix.Types.propertyGroup(Traduci("frmDeviceEditor", "LABEL_CH_MAINPROPERTYGROUP", Nothing), MainProps, True, True))
+        AvailableGroups.Add(0, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_MAINPROPERTYGROUP", Nothing), MainProps, True, True))
 
         '****************NAME*********************************
         Dim NameProps As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
         ' The column name follows the current language number: Str gives a leading space for
         ' non-negative numbers and Trim removes it, so Lingua = 2 reads and writes column
         ' "VarNameL2".
-        NameProps.Add(15, New ValnoTix.Types.propertyItem("VarNameL" & Trim(Str(Lingua)), Traduci("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING))
+        NameProps.Add(15, New ValnoTix.Types.propertyItem("VarNameL" & Trim(Str(Lingua)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING))
 
-        NameProps.Add(16, New ValnoTix.Types.propertyItem("DescL" & Trim(Str(Lingua)), Traduci("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING))
+        NameProps.Add(16, New ValnoTix.Types.propertyItem("DescL" & Trim(Str(Lingua)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING))
 
-        NameProps.Add(17, New ValnoTix.Types.propertyItem("ASAPName", Traduci("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING, Nothing, "", Nothing, USED_IN_ELF, USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
+        NameProps.Add(17, New ValnoTix.Types.propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING, Nothing, "", Nothing, USED_IN_ELF, USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
 
-        NameProps.Add(18, New ValnoTix.Types.propertyItem("ASAP3UsesELFAddress", Traduci("frmDeviceEditor", "LABEL_C_ASAP3USESELFADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.BOOL, Nothing, Nothing, Nothing, USED_IN_ELF, USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
+        NameProps.Add(18, New ValnoTix.Types.propertyItem("ASAP3UsesELFAddress", GetLangItem("frmDeviceEditor", "LABEL_C_ASAP3USESELFADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.BOOL, Nothing, Nothing, Nothing, USED_IN_ELF, USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
         'Name
-        AvailableGroups.Add(1, New ValnoTix.Types.propertyGroup(Traduci("frmDeviceEditor", "LABEL_CH_NAMESPROPERTYGROUP", Nothing), NameProps, True, True))
+        AvailableGroups.Add(1, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NAMESPROPERTYGROUP", Nothing), NameProps, True, True))
 
         '****************EV*********************************
         Dim EVProps As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
         ' The item is shown only when both NOT_USED_IN_ELF and ASAP2_EXPORT_ENABLED hold.
-        EVProps.Add(60, New ValnoTix.Types.propertyItem("Exportable", Traduci("frmDeviceEditor", "LABEL_C_EXPORTTOASAP2", Nothing), PROPERTYCONTROL_ITEMTYPE.BOOL, Nothing, Nothing, Nothing, True, NOT_USED_IN_ELF And ASAP2_EXPORT_ENABLED))
-        EVProps.Add(61, New ValnoTix.Types.propertyItem("Open", Traduci("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing), PROPERTYCONTROL_ITEMTYPE.BOOL, Nothing, Nothing, Nothing, True, True, Nothing, Nothing, -1, Double.NaN, Double.NaN, Traduci("ToolTip", "OPENVARIABLE", Nothing)))
+        EVProps.Add(60, New ValnoTix.Types.propertyItem("Exportable", GetLangItem("frmDeviceEditor", "LABEL_C_EXPORTTOASAP2", Nothing), PROPERTYCONTROL_ITEMTYPE.BOOL, Nothing, Nothing, Nothing, True, NOT_USED_IN_ELF And ASAP2_EXPORT_ENABLED))
+        EVProps.Add(61, New ValnoTix.Types.propertyItem("Open", GetLangItem("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing), PROPERTYCONTROL_ITEMTYPE.BOOL, Nothing, Nothing, Nothing, True, True, Nothing, Nothing, -1, Double.NaN, Double.NaN, GetLangItem("ToolTip", "OPENVARIABLE", Nothing)))
 
         'Name
-        AvailableGroups.Add(6, New ValnoTix.Types.propertyGroup(Traduci("frmDeviceEditor", "LABEL_CH_EVPROPERTYGROUP", Nothing), EVProps, True, True))
+        AvailableGroups.Add(6, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_EVPROPERTYGROUP", Nothing), EVProps, True, True))
 
         '****************NOTES*********************************
         Dim NotesProps As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
@@ -105,10 +105,10 @@ Partial Class ArrayContainerControl
         txtMulti.Font = New Font(txtMulti.Font.FontFamily, txtMulti.Font.Size * ArrayBar.FontScale)
         ' The value is ten times the scaled font size. An 8.25 pt font at scale 1 gives CInt(82.5)
         ' = 82, since CInt rounds halves to even.
-        NotesProps.Add(70, New ValnoTix.Types.propertyItem("Notes", Traduci("frmDeviceEditor", "LABEL_C_NOTES", Nothing), PROPERTYCONTROL_ITEMTYPE.LONGTEXT, txtMulti, Nothing, Nothing, True, True, Nothing, Nothing, CInt(txtMulti.Font.Size * 10)))
+        NotesProps.Add(70, New ValnoTix.Types.propertyItem("Notes", GetLangItem("frmDeviceEditor", "LABEL_C_NOTES", Nothing), PROPERTYCONTROL_ITEMTYPE.LONGTEXT, txtMulti, Nothing, Nothing, True, True, Nothing, Nothing, CInt(txtMulti.Font.Size * 10)))
 
         'Name
-        AvailableGroups.Add(7, New ValnoTix.Types.propertyGroup(Traduci("frmDeviceEditor", "LABEL_CH_NOTESGROUP", Nothing), NotesProps, True, True))
+        AvailableGroups.Add(7, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NOTESGROUP", Nothing), NotesProps, True, True))
 
         ArrayBar.AddGroups(AvailableGroups)
         AddHandler ArrayBar.SomethingHasHappened, AddressOf ArrayBar_SomethingHasHappened

@@ -144,9 +144,9 @@ Partial Public Class ArrayContainerControl
 
     Private Sub Array_FULL_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        cerca.ToolTipText = MLH("frmDeviceEditor", "TXT35", Nothing)
+        cerca.ToolTipText = GetLangItem("frmDeviceEditor", "TXT35", Nothing)
 
-        Array_pulsante_eredita.Text = MLH("frmDeviceEditor", "BUTTON_COMMON_INHERITS", Nothing)
+        Array_pulsante_eredita.Text = GetLangItem("frmDeviceEditor", "BUTTON_COMMON_INHERITS", Nothing)
 
         MyNavigator.Visible = True
         ReadOnly_Array = False

@@ -19,75 +19,75 @@ Partial Public Class ArrayContainerControl
     ''' </summary>
     Sub AggiornaVariabiliModificabiliBpArray_AssiInclusi(ByVal V_Control As BpControl, ByVal prefisso As String, ByVal riga As DataRow)
         ' variabili uguali per tutti gli asselli e sempre editabili (descrizione)
-        V_Control.BpControlSuperGrid.ChangeItem(90, , , , True)
+        V_Control.BpBar.ChangeItem(90, , , , True)
 
         ' variabili uguali per tutti gli asselli ma non sempre editabili
-        V_Control.BpControlSuperGrid.ChangeItem(20, , , , True)
-        V_Control.BpControlSuperGrid.ChangeItem(22, , , , True)
-        V_Control.BpControlSuperGrid.ChangeItem(25, , , , True)
-        V_Control.BpControlSuperGrid.ChangeItem(21, , , , True)
-        V_Control.BpControlSuperGrid.ChangeItem(26, , , , True)
-        V_Control.BpControlSuperGrid.ChangeItem(33, , , , True)
-        V_Control.BpControlSuperGrid.ChangeItem(34, , , , True)
+        V_Control.BpBar.ChangeItem(20, , , , True)
+        V_Control.BpBar.ChangeItem(22, , , , True)
+        V_Control.BpBar.ChangeItem(25, , , , True)
+        V_Control.BpBar.ChangeItem(21, , , , True)
+        V_Control.BpBar.ChangeItem(26, , , , True)
+        V_Control.BpBar.ChangeItem(33, , , , True)
+        V_Control.BpBar.ChangeItem(34, , , , True)
 
         ' modifico la variabile che contiene il nome della pagina grafica dalla quale selezionare le variabili
         Dim row As ValnoTix.EditSelectRowControl = New ValnoTix.EditSelectRowControl
         ' The selector row is passed in, its buttons are set, and it is passed again so the grid
         ' gets the final button state.
-        V_Control.BpControlSuperGrid.ChangeItem(93, row, , , True, True)
+        V_Control.BpBar.ChangeItem(93, row, , , True, True)
         row.Edit.Visible = False
         row.Select.Enabled = True
         row.Clear.Enabled = True
-        V_Control.BpControlSuperGrid.ChangeItem(93, row)
+        V_Control.BpBar.ChangeItem(93, row)
 
         ' colore link label
-        V_Control.BpControlSuperGrid.ChangeItem(94, , , , True, row.VariableName.Text.Trim <> "")
+        V_Control.BpBar.ChangeItem(94, , , , True, row.VariableName.Text.Trim <> "")
 
         'variabili locali setting automatici e manuali
-        V_Control.BpControlSuperGrid.ChangeItem(90, , CStr(riga.Item(prefisso & "Label")), , , True)
+        V_Control.BpBar.ChangeItem(90, , CStr(riga.Item(prefisso & "Label")), , , True)
         ' identificativo formula e scaling
-        V_Control.BpControlSuperGrid.ChangeItem(20, , , , , True)
-        V_Control.BpControlSuperGrid.ChangeItem(33, , , , , True)
-        V_Control.BpControlSuperGrid.ChangeItem(34, , , , , True)
+        V_Control.BpBar.ChangeItem(20, , , , , True)
+        V_Control.BpBar.ChangeItem(33, , , , , True)
+        V_Control.BpBar.ChangeItem(34, , , , , True)
         ' For BreakPoint3_ row 92 is switched on here, but the monotonicity step below writes no
         ' value into it.
-        V_Control.BpControlSuperGrid.ChangeItem(92, , , , , prefisso <> "Var_")
+        V_Control.BpBar.ChangeItem(92, , , , , prefisso <> "Var_")
         'valori min e max letti dal file dat 
-        V_Control.BpControlSuperGrid.ChangeItem(22, , NUM_to_STRINGA_decimali_significativi(riga.Item(prefisso & "MinEdit"), 10, "."), , , , , , riga.Item(prefisso & "Min"), riga.Item(prefisso & "MaxEdit"))
-        V_Control.BpControlSuperGrid.ChangeItem(25, , NUM_to_STRINGA_decimali_significativi(riga.Item(prefisso & "MaxEdit"), 10, "."), , , , , , riga.Item(prefisso & "MinEdit"), riga.Item(prefisso & "Max"))
+        V_Control.BpBar.ChangeItem(22, , NUM_to_STRINGA_decimali_significativi(riga.Item(prefisso & "MinEdit"), 10, "."), , , , , , riga.Item(prefisso & "Min"), riga.Item(prefisso & "MaxEdit"))
+        V_Control.BpBar.ChangeItem(25, , NUM_to_STRINGA_decimali_significativi(riga.Item(prefisso & "MaxEdit"), 10, "."), , , , , , riga.Item(prefisso & "MinEdit"), riga.Item(prefisso & "Max"))
         'valori forzati dai vincolioltre la ridondanza su formato minimo e massimo
-        V_Control.BpControlSuperGrid.ChangeItem(21, , NUM_to_STRINGA_decimali_significativi(riga.Item(prefisso & "Min"), 10, "."))
-        V_Control.BpControlSuperGrid.ChangeItem(26, , NUM_to_STRINGA_decimali_significativi(riga.Item(prefisso & "Max"), 10, "."))
+        V_Control.BpBar.ChangeItem(21, , NUM_to_STRINGA_decimali_significativi(riga.Item(prefisso & "Min"), 10, "."))
+        V_Control.BpBar.ChangeItem(26, , NUM_to_STRINGA_decimali_significativi(riga.Item(prefisso & "Max"), 10, "."))
         ' Runs only after all four limit rows (21, 22, 25, 26) hold their new text, so the check
         ' compares values from the same axis.
         V_Control.VerificaMinimoMassimoBP()
 
         ' monotonicity 
-        If prefisso <> "Var_" And prefisso <> "BreakPoint3_" Then V_Control.BpControlSuperGrid.ChangeItem(92, , V_Control.GetDescrizioneMonotonicityDaIDMonotonicy(riga.Item(prefisso & "Monotonicity")))
+        If prefisso <> "Var_" And prefisso <> "BreakPoint3_" Then V_Control.BpBar.ChangeItem(92, , V_Control.GetDescrizioneMonotonicityDaIDMonotonicy(riga.Item(prefisso & "Monotonicity")))
 
         ' count
-        If prefisso <> "Var_" And prefisso <> "BreakPoint3_" Then V_Control.BpControlSuperGrid.ChangeItem(91, , CStr(riga.Item(prefisso & "Count")), , True, True) Else V_Control.BpControlSuperGrid.ChangeItem(91, , , , False, False)
+        If prefisso <> "Var_" And prefisso <> "BreakPoint3_" Then V_Control.BpBar.ChangeItem(91, , CStr(riga.Item(prefisso & "Count")), , True, True) Else V_Control.BpBar.ChangeItem(91, , , , False, False)
 
         ' formato
-        V_Control.BpControlSuperGrid.ChangeItem(33, , CStr(riga.Item(prefisso & "Format")))
+        V_Control.BpBar.ChangeItem(33, , CStr(riga.Item(prefisso & "Format")))
         ' The error flag is set in both branches so a flag left by a previously shown axis is
         ' cleared.
         If FormatoCorretto(riga.Item(prefisso & "Format")) = False Then
-            V_Control.BpControlSuperGrid.SetItemIsInError(33, True)
+            V_Control.BpBar.SetItemIsInError(33, True)
         Else
-            V_Control.BpControlSuperGrid.SetItemIsInError(33, False)
+            V_Control.BpBar.SetItemIsInError(33, False)
         End If
 
         ' unità di misura
-        V_Control.BpControlSuperGrid.ChangeItem(34, , CStr(riga.Item(prefisso & "Unit")))
+        V_Control.BpBar.ChangeItem(34, , CStr(riga.Item(prefisso & "Unit")))
 
         ' asse di riferimento
         Dim XReferenceChannel As String = CStr(riga.Item(prefisso & "ReferenceChannel")).Trim
         ' An empty trimmed channel name turns off the link label colour set just below.
-        V_Control.BpControlSuperGrid.ChangeItem(93, , XReferenceChannel)
+        V_Control.BpBar.ChangeItem(93, , XReferenceChannel)
 
         'colore link label
-        V_Control.BpControlSuperGrid.ChangeItem(94, , , , , XReferenceChannel <> "")
+        V_Control.BpBar.ChangeItem(94, , , , , XReferenceChannel <> "")
 
     End Sub
 
@@ -97,43 +97,43 @@ Partial Public Class ArrayContainerControl
     ''' </summary>
     Sub AggiornaVariabiliModificabiliBpArray_SenzaAssi(ByVal V_Control As BpControl, ByVal prefisso As String, ByVal riga As DataRow)
         ' variabili che allargo
-        V_Control.BpControlSuperGrid.ChangeItem(90, , , , False)
+        V_Control.BpBar.ChangeItem(90, , , , False)
 
         ' variabili non uguali per tutti gli asselli e non sempre editabili
-        V_Control.BpControlSuperGrid.ChangeItem(20, , , , False)
-        V_Control.BpControlSuperGrid.ChangeItem(22, , , , False)
-        V_Control.BpControlSuperGrid.ChangeItem(25, , , , False)
-        V_Control.BpControlSuperGrid.ChangeItem(21, , , , False)
-        V_Control.BpControlSuperGrid.ChangeItem(26, , , , False)
-        V_Control.BpControlSuperGrid.ChangeItem(33, , , , False)
-        V_Control.BpControlSuperGrid.ChangeItem(34, , , , False)
+        V_Control.BpBar.ChangeItem(20, , , , False)
+        V_Control.BpBar.ChangeItem(22, , , , False)
+        V_Control.BpBar.ChangeItem(25, , , , False)
+        V_Control.BpBar.ChangeItem(21, , , , False)
+        V_Control.BpBar.ChangeItem(26, , , , False)
+        V_Control.BpBar.ChangeItem(33, , , , False)
+        V_Control.BpBar.ChangeItem(34, , , , False)
 
         ' modifico la variabile che contiene il nome della pagina grafica dalla quale selezionare le variabili
         Dim row As ValnoTix.EditSelectRowControl = New ValnoTix.EditSelectRowControl
-        V_Control.BpControlSuperGrid.ChangeItem(93, row, , , , False)
+        V_Control.BpBar.ChangeItem(93, row, , , , False)
 
         'colore link label
-        V_Control.BpControlSuperGrid.ChangeItem(94, , , , , False)
+        V_Control.BpBar.ChangeItem(94, , , , , False)
 
         'variabili escluse e non editabili
-        V_Control.BpControlSuperGrid.ChangeItem(90, , , , , False)
-        V_Control.BpControlSuperGrid.ChangeItem(20, , , , , False)
+        V_Control.BpBar.ChangeItem(90, , , , , False)
+        V_Control.BpBar.ChangeItem(20, , , , , False)
         'minimo e massimo lasciato libero dai vincoli
-        V_Control.BpControlSuperGrid.ChangeItem(22, , , , , False)
-        V_Control.BpControlSuperGrid.ChangeItem(25, , , , , False)
-        V_Control.BpControlSuperGrid.ChangeItem(21, , , , , False)
-        V_Control.BpControlSuperGrid.ChangeItem(26, , , , , False)
-        V_Control.BpControlSuperGrid.ChangeItem(33, , , , , False)
-        V_Control.BpControlSuperGrid.ChangeItem(34, , , , , False)
+        V_Control.BpBar.ChangeItem(22, , , , , False)
+        V_Control.BpBar.ChangeItem(25, , , , , False)
+        V_Control.BpBar.ChangeItem(21, , , , , False)
+        V_Control.BpBar.ChangeItem(26, , , , , False)
+        V_Control.BpBar.ChangeItem(33, , , , , False)
+        V_Control.BpBar.ChangeItem(34, , , , , False)
         ' monotonicity
-        V_Control.BpControlSuperGrid.ChangeItem(92, , , , , False)
+        V_Control.BpBar.ChangeItem(92, , , , , False)
         'count no add remove
         If prefisso <> "Var_" And prefisso <> "BreakPoint3_" Then
             ' The Count column is optional in this table, and reading a missing column from a
             ' DataRow throws.
-            If riga.Table.Columns.Contains(prefisso & "Count") Then V_Control.BpControlSuperGrid.ChangeItem(91, , CStr(riga.Item(prefisso & "Count")), , True, True) Else V_Control.BpControlSuperGrid.ChangeItem(91, , , , False, False)
+            If riga.Table.Columns.Contains(prefisso & "Count") Then V_Control.BpBar.ChangeItem(91, , CStr(riga.Item(prefisso & "Count")), , True, True) Else V_Control.BpBar.ChangeItem(91, , , , False, False)
         Else
-            V_Control.BpControlSuperGrid.ChangeItem(91, , , , False, False)
+            V_Control.BpBar.ChangeItem(91, , , , False, False)
         End If
 
     End Sub
@@ -143,69 +143,69 @@ Partial Public Class ArrayContainerControl
     ''' here.
     ''' </summary>
     Sub AggiornaVariabiliModificabiliBpArray_AssiCondivisi(ByVal V_Control As BpControl, ByVal prefisso As String, ByVal riga As DataRow)
-        V_Control.BpControlSuperGrid.ChangeItem(20, , , , False, True)
+        V_Control.BpBar.ChangeItem(20, , , , False, True)
 
         ' variabili uguali per tutti gli asselli ma non sempre editabili
-        V_Control.BpControlSuperGrid.ChangeItem(33, , , , , True)
-        V_Control.BpControlSuperGrid.ChangeItem(34, , , , , True)
+        V_Control.BpBar.ChangeItem(33, , , , , True)
+        V_Control.BpBar.ChangeItem(34, , , , , True)
 
         ' monotonicity
-        V_Control.BpControlSuperGrid.ChangeItem(92, , , , , (prefisso <> "Var_"))
+        V_Control.BpBar.ChangeItem(92, , , , , (prefisso <> "Var_"))
 
         ' variabili uguali per tutti gli asselli e sempre editabili (descrizione allargato)
-        V_Control.BpControlSuperGrid.ChangeItem(90, , , , , True)
+        V_Control.BpBar.ChangeItem(90, , , , , True)
 
         ' modifico la variabile che contiene il nome della pagina grafica dalla quale selezionare le variabili
         Dim row As ValnoTix.EditSelectRowControl = New ValnoTix.EditSelectRowControl
-        V_Control.BpControlSuperGrid.ChangeItem(93, row, , , False, True)
+        V_Control.BpBar.ChangeItem(93, row, , , False, True)
         row.Edit.Visible = False
         row.Select.Enabled = False
         row.Clear.Enabled = False
 
         'colore link label
-        V_Control.BpControlSuperGrid.ChangeItem(94, , , , False, row.VariableName.Text.Trim <> "")
+        V_Control.BpBar.ChangeItem(94, , , , False, row.VariableName.Text.Trim <> "")
 
         ' variabili non uguali per tutti gli asselli e non sempre editabili
-        V_Control.BpControlSuperGrid.ChangeItem(90, , , , False)
-        V_Control.BpControlSuperGrid.ChangeItem(20, , , , False)
-        V_Control.BpControlSuperGrid.ChangeItem(22, , , , False)
-        V_Control.BpControlSuperGrid.ChangeItem(25, , , , False)
-        V_Control.BpControlSuperGrid.ChangeItem(21, , , , False)
-        V_Control.BpControlSuperGrid.ChangeItem(26, , , , False, True)
-        V_Control.BpControlSuperGrid.ChangeItem(33, , , , False)
-        V_Control.BpControlSuperGrid.ChangeItem(34, , , , False)
+        V_Control.BpBar.ChangeItem(90, , , , False)
+        V_Control.BpBar.ChangeItem(20, , , , False)
+        V_Control.BpBar.ChangeItem(22, , , , False)
+        V_Control.BpBar.ChangeItem(25, , , , False)
+        V_Control.BpBar.ChangeItem(21, , , , False)
+        V_Control.BpBar.ChangeItem(26, , , , False, True)
+        V_Control.BpBar.ChangeItem(33, , , , False)
+        V_Control.BpBar.ChangeItem(34, , , , False)
 
         ' variabili escluse e non editabili
-        V_Control.BpControlSuperGrid.ChangeItem(91, , , , False, True)
+        V_Control.BpBar.ChangeItem(91, , , , False, True)
 
 
         ' Only one shared row fills the grid; with zero or several rows every value below is
         ' blanked instead.
         If V_Control.righessecondiviso.Length = 1 Then
-            V_Control.BpControlSuperGrid.ChangeItem(90, , CStr(V_Control.righessecondiviso(0).Item("BreakPoint1_Label")))
-            V_Control.BpControlSuperGrid.ChangeItem(22, , NUM_to_STRINGA_decimali_significativi(V_Control.righessecondiviso(0).Item("BreakPoint1_MinEdit"), 10, "."), , , , , , V_Control.righessecondiviso(0).Item("BreakPoint1_Min"), V_Control.righessecondiviso(0).Item("BreakPoint1_MaxEdit"))
-            V_Control.BpControlSuperGrid.ChangeItem(25, , NUM_to_STRINGA_decimali_significativi(V_Control.righessecondiviso(0).Item("BreakPoint1_MaxEdit"), 10, "."), , , , , , V_Control.righessecondiviso(0).Item("BreakPoint1_MinEdit"), V_Control.righessecondiviso(0).Item("BreakPoint1_Max"))
-            V_Control.BpControlSuperGrid.ChangeItem(21, , NUM_to_STRINGA_decimali_significativi(V_Control.righessecondiviso(0).Item("BreakPoint1_Min"), 10, "."))
-            V_Control.BpControlSuperGrid.ChangeItem(26, , NUM_to_STRINGA_decimali_significativi(V_Control.righessecondiviso(0).Item("BreakPoint1_Max"), 10, "."))
+            V_Control.BpBar.ChangeItem(90, , CStr(V_Control.righessecondiviso(0).Item("BreakPoint1_Label")))
+            V_Control.BpBar.ChangeItem(22, , NUM_to_STRINGA_decimali_significativi(V_Control.righessecondiviso(0).Item("BreakPoint1_MinEdit"), 10, "."), , , , , , V_Control.righessecondiviso(0).Item("BreakPoint1_Min"), V_Control.righessecondiviso(0).Item("BreakPoint1_MaxEdit"))
+            V_Control.BpBar.ChangeItem(25, , NUM_to_STRINGA_decimali_significativi(V_Control.righessecondiviso(0).Item("BreakPoint1_MaxEdit"), 10, "."), , , , , , V_Control.righessecondiviso(0).Item("BreakPoint1_MinEdit"), V_Control.righessecondiviso(0).Item("BreakPoint1_Max"))
+            V_Control.BpBar.ChangeItem(21, , NUM_to_STRINGA_decimali_significativi(V_Control.righessecondiviso(0).Item("BreakPoint1_Min"), 10, "."))
+            V_Control.BpBar.ChangeItem(26, , NUM_to_STRINGA_decimali_significativi(V_Control.righessecondiviso(0).Item("BreakPoint1_Max"), 10, "."))
             ' The stored monotonicity value is used directly as an index into MonoNameList, unlike
             ' the lookup used for built-in axes, so it must lie within the list's range.
-            V_Control.BpControlSuperGrid.ChangeItem(92, , V_Control.MonoNameList.Item(V_Control.righessecondiviso(0).Item("BreakPoint1_Monotonicity")))
+            V_Control.BpBar.ChangeItem(92, , V_Control.MonoNameList.Item(V_Control.righessecondiviso(0).Item("BreakPoint1_Monotonicity")))
             ' Both branches write the same format text; only the error flag differs.
             If FormatoCorretto(V_Control.righessecondiviso(0).Item("BreakPoint1_Format")) = False Then
-                V_Control.BpControlSuperGrid.SetItemIsInError(33, True)
-                V_Control.BpControlSuperGrid.ChangeItem(33, , CStr(V_Control.righessecondiviso(0).Item("BreakPoint1_Format")))
+                V_Control.BpBar.SetItemIsInError(33, True)
+                V_Control.BpBar.ChangeItem(33, , CStr(V_Control.righessecondiviso(0).Item("BreakPoint1_Format")))
             Else
-                V_Control.BpControlSuperGrid.SetItemIsInError(33, False)
-                V_Control.BpControlSuperGrid.ChangeItem(33, , CStr(V_Control.righessecondiviso(0).Item("BreakPoint1_Format")))
+                V_Control.BpBar.SetItemIsInError(33, False)
+                V_Control.BpBar.ChangeItem(33, , CStr(V_Control.righessecondiviso(0).Item("BreakPoint1_Format")))
             End If
-            V_Control.BpControlSuperGrid.ChangeItem(34, , CStr(V_Control.righessecondiviso(0).Item("BreakPoint1_Unit")))
+            V_Control.BpBar.ChangeItem(34, , CStr(V_Control.righessecondiviso(0).Item("BreakPoint1_Unit")))
             ' Unlike built-in axes, this channel name is not trimmed, so a name of only spaces
             ' still turns the link label colour on.
             Dim XReferenceChannel As String = V_Control.righessecondiviso(0).Item("BreakPoint1_ReferenceChannel")
-            V_Control.BpControlSuperGrid.ChangeItem(93, , XReferenceChannel)
+            V_Control.BpBar.ChangeItem(93, , XReferenceChannel)
 
             'colore link label
-            V_Control.BpControlSuperGrid.ChangeItem(94, , , , , XReferenceChannel <> "")
+            V_Control.BpBar.ChangeItem(94, , , , , XReferenceChannel <> "")
 
             ' scaling and formula
             Dim ScalingIdVar As String = ""
@@ -215,29 +215,29 @@ Partial Public Class ArrayContainerControl
             ' The formula identifier takes precedence over the scaling identifier in row 20; when
             ' neither column exists the row gets an empty string.
             If FormulaIdVar <> "" Then
-                V_Control.BpControlSuperGrid.ChangeItem(20, , FormulaIdVar)
+                V_Control.BpBar.ChangeItem(20, , FormulaIdVar)
             Else
-                V_Control.BpControlSuperGrid.ChangeItem(20, , ScalingIdVar)
+                V_Control.BpBar.ChangeItem(20, , ScalingIdVar)
             End If
 
             ' The Count column is looked up in the table named by NomeTabella, not in the shared
             ' row's own table, so NomeTabella must be set before this runs.
-            If arraytableadapter.Tables(NomeTabella).Columns.Contains("BreakPoint1_Count") Then V_Control.BpControlSuperGrid.ChangeItem(91, , CStr(V_Control.righessecondiviso(0).Item("BreakPoint1_Count")))
+            If arraytableadapter.Tables(NomeTabella).Columns.Contains("BreakPoint1_Count") Then V_Control.BpBar.ChangeItem(91, , CStr(V_Control.righessecondiviso(0).Item("BreakPoint1_Count")))
             ' Modifiche per gestione assi mixati 21/01/2013
             RecuperaValoriAssiMixati(riga, prefisso)
         Else
-            V_Control.BpControlSuperGrid.ChangeItem(90, , "")
-            V_Control.BpControlSuperGrid.ChangeItem(22, , "", , False)
-            V_Control.BpControlSuperGrid.ChangeItem(25, , "", , False)
-            V_Control.BpControlSuperGrid.ChangeItem(21, , "")
-            V_Control.BpControlSuperGrid.ChangeItem(26, , "")
+            V_Control.BpBar.ChangeItem(90, , "")
+            V_Control.BpBar.ChangeItem(22, , "", , False)
+            V_Control.BpBar.ChangeItem(25, , "", , False)
+            V_Control.BpBar.ChangeItem(21, , "")
+            V_Control.BpBar.ChangeItem(26, , "")
             ' The first MonoNameList entry serves as the blank choice.
-            V_Control.BpControlSuperGrid.ChangeItem(92, , V_Control.MonoNameList.Item(0))
-            V_Control.BpControlSuperGrid.ChangeItem(33, , "")
-            V_Control.BpControlSuperGrid.ChangeItem(34, , "")
-            V_Control.BpControlSuperGrid.ChangeItem(93, , "")
-            V_Control.BpControlSuperGrid.ChangeItem(94, , "", , , False)
-            V_Control.BpControlSuperGrid.ChangeItem(91, , "")
+            V_Control.BpBar.ChangeItem(92, , V_Control.MonoNameList.Item(0))
+            V_Control.BpBar.ChangeItem(33, , "")
+            V_Control.BpBar.ChangeItem(34, , "")
+            V_Control.BpBar.ChangeItem(93, , "")
+            V_Control.BpBar.ChangeItem(94, , "", , , False)
+            V_Control.BpBar.ChangeItem(91, , "")
         End If
 
     End Sub

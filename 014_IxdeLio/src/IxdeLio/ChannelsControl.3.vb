@@ -27,8 +27,8 @@ Partial Public Class ChannelsControl
             If (IndiceRecordCanaleCorrenteBase0 >= 0) Then
                 Dim SetModified As Boolean
                 PasswordManagement.AddPropertyChanged(TrackPropertyChanges, _
-                                          DsDeviceEditor.Tables("Channels").Rows(CanaleCorrente0.IndiceRecordCanaleCorrenteBase0), _
-                                          DsDeviceEditor, _
+                                          DeviceDataSet.Tables("Channels").Rows(CanaleCorrente0.IndiceRecordCanaleCorrenteBase0), _
+                                          DeviceDataSet, _
                                           SetModified)
                 ' The sample refresh runs only when the tracking call reports a change.
                 If SetModified Then
@@ -47,8 +47,8 @@ Partial Public Class ChannelsControl
                 If (IndiceRecordCanaleCorrenteBase0 >= 0) Then
                     Dim SetModified As Boolean
                     PasswordManagement.AddPropertyChanged(TrackPropertyChanges, _
-                                              DsDeviceEditor.Tables("Channels").Rows(CanaleCorrente0.IndiceRecordCanaleCorrenteBase0), _
-                                              DsDeviceEditor, _
+                                              DeviceDataSet.Tables("Channels").Rows(CanaleCorrente0.IndiceRecordCanaleCorrenteBase0), _
+                                              DeviceDataSet, _
                                               SetModified)
                     ' The sample refresh runs only when the tracking call reports a change.
                     If SetModified Then
@@ -97,7 +97,7 @@ Partial Public Class ChannelsControl
 
     Private Sub CanDatiLoggerNBytes_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CanDatiLoggerNBytes.TextChanged
         ' Writes the text into the row on every change, not only on Enter or leave.
-        If (IndiceRecordCanaleCorrenteBase0 >= 0) Then ProgramProperties.RightManageRowText(DsDeviceEditor.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0), CanDatiLoggerNBytes, False, "", False, False)
+        If (IndiceRecordCanaleCorrenteBase0 >= 0) Then ProgramProperties.RightManageRowText(DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0), CanDatiLoggerNBytes, False, "", False, False)
     End Sub
 
 #End Region
@@ -108,11 +108,11 @@ Partial Public Class ChannelsControl
         If ModificaAbilitata Then
             If ListaCorrezioni_SelectedIndex >= 0 Then
                 Dim NewVal As Short = CType(ListaCorrezioni_SelectedIndex, Short)
-                Dim OldVal As String = CStr(DsDeviceEditor.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0)("CorrectionType"))
+                Dim OldVal As String = CStr(DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0)("CorrectionType"))
                 ' The column holds text, so the comparison and the write use the string form of
                 ' the index. The dependent refreshes run only on a real change.
                 If OldVal <> CType(NewVal, String) Then
-                    DsDeviceEditor.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0)("CorrectionType") = CType(NewVal, String)
+                    DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0)("CorrectionType") = CType(NewVal, String)
                     ProgramProperties.SetAutomaticConfigurationModified(True)
                     ProgramProperties.CanaliRelatedByChannelsTable(CHANNELS_ALL)
                     ProgramProperties.RiempiListaSchema()
@@ -126,7 +126,7 @@ Partial Public Class ChannelsControl
 
         ' Type is read before the index check below, so the current row of CanaleCorrente0 must
         ' exist when this runs. Val turns non-numeric text into 0.
-        Dim OldChannelType As Int32 = CInt(Val(DsDeviceEditor.Tables("Channels").Rows(CanaleCorrente0.IndiceRecordCanaleCorrenteBase0)("Type")))
+        Dim OldChannelType As Int32 = CInt(Val(DeviceDataSet.Tables("Channels").Rows(CanaleCorrente0.IndiceRecordCanaleCorrenteBase0)("Type")))
         Dim LowOrderOldChannelType As Int32 = OldChannelType And &HFF
 
         ' Type packs two fields: the conversion type in the high byte and the data type in the low
@@ -143,7 +143,7 @@ Partial Public Class ChannelsControl
             If (IndiceRecordCanaleCorrenteBase0 >= 0) Then
                 backColorRet = System.Drawing.SystemColors.WindowText
                 codeText = CStr(NewValueShort)
-                FindRet = ProgramProperties.HowManageTextProperty(DsDeviceEditor.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0),
+                FindRet = ProgramProperties.HowManageTextProperty(DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0),
                                                       "Type",
                                                       codeText,
                                                       True,
@@ -160,13 +160,13 @@ Partial Public Class ChannelsControl
             ProgramProperties.FillSelectorChannelInfoControls()
             If Not Modifica_Bloccata Then
                 PasswordManagement.AddPropertyChanged(TrackPropertyChanges, _
-                                                      DsDeviceEditor.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0), _
+                                                      DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0), _
                                                       SetModified, _
                                                       False)
 
                 PasswordManagement.AddPropertyChanged(TrackPropertyChanges, _
-                                                      DsDeviceEditor.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0), _
-                                                      DsDeviceEditor, _
+                                                      DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0), _
+                                                      DeviceDataSet, _
                                                       SetModified)
                 ' The configuration is flagged and the channel controls refilled only when the
                 ' tracking call reports a change.
@@ -189,7 +189,7 @@ Partial Public Class ChannelsControl
         End If
     End Sub
     Public Sub SelDataType_SelectedIndexChanged_Code(ByVal SelDataTypeIndex As Integer)
-        Dim OldChannelType As Int32 = CInt(Val(DsDeviceEditor.Tables("Channels").Rows(CanaleCorrente0.IndiceRecordCanaleCorrenteBase0)("Type")))
+        Dim OldChannelType As Int32 = CInt(Val(DeviceDataSet.Tables("Channels").Rows(CanaleCorrente0.IndiceRecordCanaleCorrenteBase0)("Type")))
         ' This mask keeps the high byte, the conversion type, despite the variable's name. For
         ' example, old Type 517 (&H205) with SelDataTypeIndex 3 gives &H200 Or 3 = 515.
         Dim LowOrderOldChannelType As Int32 = OldChannelType And &HFF00
@@ -200,7 +200,7 @@ Partial Public Class ChannelsControl
                 Dim backColorRet As Color = System.Drawing.SystemColors.WindowText
                 Dim OffLimitField As Boolean
                 Dim codeText As String = CStr(NewValueShort)
-                ProgramProperties.HowManageTextProperty(DsDeviceEditor.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0),
+                ProgramProperties.HowManageTextProperty(DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0),
                                                "Type",
                                                codeText,
                                                True,
@@ -219,21 +219,21 @@ Partial Public Class ChannelsControl
             If newValueIndex >= 0 Then
                 ' The list index is stored through CodifyLoggerMaxPer, not as the raw index.
                 Dim NewPer As Short = PasswordManagement.CodifyLoggerMaxPer(CShort(newValueIndex))
-                If CStr(DsDeviceEditor.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0)("LoggerMaxPer")) <> CType(NewPer, String) Then
-                    DsDeviceEditor.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0)("LoggerMaxPer") = CType(NewPer, String)
+                If CStr(DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0)("LoggerMaxPer")) <> CType(NewPer, String) Then
+                    DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0)("LoggerMaxPer") = CType(NewPer, String)
                     ProgramProperties.SetAutomaticConfigurationModified(True)
                     ' AcceptChanges commits pending edits on every row of Channels, not just this
                     ' one, so their RowState returns to Unchanged. The modified flag is set first
                     ' for that reason.
-                    DsDeviceEditor.Tables("Channels").AcceptChanges()
+                    DeviceDataSet.Tables("Channels").AcceptChanges()
                     ProgramProperties.RiempiListaSchema()
                 End If
             Else
                 ' With no selection (negative index) the period is stored as "0".
-                If CStr(DsDeviceEditor.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0)("LoggerMaxPer")) <> "0" Then
-                    DsDeviceEditor.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0)("LoggerMaxPer") = "0"
+                If CStr(DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0)("LoggerMaxPer")) <> "0" Then
+                    DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0)("LoggerMaxPer") = "0"
                     ProgramProperties.SetAutomaticConfigurationModified(True)
-                    DsDeviceEditor.Tables("Channels").AcceptChanges()
+                    DeviceDataSet.Tables("Channels").AcceptChanges()
                     ProgramProperties.RiempiListaSchema()
                 End If
             End If

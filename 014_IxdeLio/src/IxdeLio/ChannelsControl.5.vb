@@ -12,7 +12,7 @@ Partial Public Class ChannelsControl
   Public Sub UpdateChannel(ByVal ownerform As Form)
     ' A reload only runs when nothing is pending. The copy below is followed by AcceptChanges on
     ' the whole dataset, which would fold any unsaved edit into the baseline.
-    If HasChanges() Or VariabiliLocali.DatasetPrincipale.HasChanges Then Exit Sub
+    If HasChanges() Or DeviceDataSet.HasChanges Then Exit Sub
     Dim HHSet As New DataSet
     Dim ritrasmissioneSenzadomandare As Boolean
     If IO.File.Exists(ECT_SharedData.GetDevice_PathAndCompleteName(VariabiliLocali.DeviceId)) Then
@@ -25,10 +25,10 @@ Partial Public Class ChannelsControl
           ' in-memory channel is left unchanged.
           Dim rows() As DataRow = MemTab.Select("TabAdr=" & Str(TabAdrCanaleCorrente)) ' legge le eventuali modifiche salvate nel dataset
           If rows.Length = 1 Then
-            For MYRecCount As Integer = 0 To VariabiliLocali.DatasetPrincipale.Tables("Channels").Rows.Count - 1
-              If CInt(VariabiliLocali.DatasetPrincipale.Tables("Channels").Rows(MYRecCount).Item("TabAdr")) = TabAdrCanaleCorrente Then
-                CopiaDataRow(rows(0), VariabiliLocali.DatasetPrincipale.Tables("Channels").Rows(MYRecCount)) ' aggiorna le eventuali modifiche
-                VariabiliLocali.DatasetPrincipale.AcceptChanges()
+            For MYRecCount As Integer = 0 To DeviceDataSet.Tables("Channels").Rows.Count - 1
+              If CInt(DeviceDataSet.Tables("Channels").Rows(MYRecCount).Item("TabAdr")) = TabAdrCanaleCorrente Then
+                CopiaDataRow(rows(0), DeviceDataSet.Tables("Channels").Rows(MYRecCount)) ' aggiorna le eventuali modifiche
+                DeviceDataSet.AcceptChanges()
                 HasChangesCh(False)
                 If TabAdrCanaleCorrente = IndiceRecordCanaleCorrenteBase0 Then VisualizzaCanale(TabAdrCanaleCorrente + 1, False)
                 Exit For
@@ -143,7 +143,7 @@ Partial Public Class ChannelsControl
         If ModifiedAll Then
           ' AcceptChanges clears the row states, so after it the control's own HasChangesCh flag
           ' is the only thing that keeps the rescale pending for saving.
-          VariabiliLocali.DatasetPrincipale.Tables("Channels").AcceptChanges()
+          DeviceDataSet.Tables("Channels").AcceptChanges()
           HasChangesCh(True)
           EnableDisableControls()
         End If
@@ -215,7 +215,7 @@ Partial Public Class ChannelsControl
     FRM_MAIN.MainTabs.SelectedTab = FRM_MAIN.MainTabs.TabPages("TabPageScalings") ' passa subito alla scheda degli scaling
     For RowCount As Integer = 0 To GetScalingsControl().ScalingsNavigator.BindingSource.Count - 1 ' ricerca dello scaling
       Dim Riga As DataRow = CType(GetScalingsControl().ScalingsNavigator.BindingSource.List(RowCount), DataRowView).Row
-      If CStr(Riga("ID")) = EstraiCodiceScaling(VariabiliLocali.DatasetPrincipale.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0), "Channel_") Then
+      If CStr(Riga("ID")) = EstraiCodiceScaling(DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0), "Channel_") Then
         GetScalingsControl().ScalingsNavigator.BindingSource.Position = RowCount
         Exit For
       End If
@@ -237,8 +237,8 @@ Partial Public Class ChannelsControl
     FRM_MAIN.Enabled = False
     ' The sort works on a copy. The live table is cleared only after the copy is sorted and
     ' renumbered, and the main form stays disabled for the whole swap.
-    Dim key As DataTable = VariabiliLocali.DatasetPrincipale.Tables("Channels").Copy
-        CopyTables(VariabiliLocali.DatasetPrincipale.Tables("Channels"), key, "")
+    Dim key As DataTable = DeviceDataSet.Tables("Channels").Copy
+        CopyTables(DeviceDataSet.Tables("Channels"), key, "")
     SortDataTable(key, ColName, " ASC")
     ' TabAdr is rewritten to the 0-based position in sorted order, so the address always equals
     ' the row index afterwards. For example, sorted addresses 4, 0, 2 become 0, 1, 2.
@@ -247,12 +247,12 @@ Partial Public Class ChannelsControl
         key.Rows(KeyRecCount).Item("TabAdr") = KeyRecCount
       End If
     Next
-    VariabiliLocali.DatasetPrincipale.Tables("Channels").Clear()
-        CopyTables(key, VariabiliLocali.DatasetPrincipale.Tables("Channels"), "")
+    DeviceDataSet.Tables("Channels").Clear()
+        CopyTables(key, DeviceDataSet.Tables("Channels"), "")
     HasChangesCh(True)
     ' As in the rescale, the rebuilt table is accepted as a baseline, and HasChangesCh(True) is
     ' what marks the new order as still to be saved.
-    VariabiliLocali.DatasetPrincipale.Tables("Channels").AcceptChanges()
+    DeviceDataSet.Tables("Channels").AcceptChanges()
     EnableDisableControls()
     FRM_MAIN.Enabled = True
   End Sub
@@ -270,7 +270,7 @@ Partial Public Class ChannelsControl
   Private Sub ConvertiValoreDefault(ByRef value As String, ByRef fc As System.Drawing.Color, ByRef bc As System.Drawing.Color)
     If VariabiliLocali.CaricamentoInCorso Then Exit Sub
     Dim NByte As Integer
-    NByte = CInt(VariabiliLocali.DatasetPrincipale.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0).Item("NByte"))
+    NByte = CInt(DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0).Item("NByte"))
     Dim cc As ScaleConverter
     Try
       ' Val returns 0 for text it cannot read, so empty gain or offset boxes count as zero. Any
@@ -332,10 +332,10 @@ Partial Public Class ChannelsControl
     CloseAllToolWindows()
     ' The index is clamped after the reload. Past the end, the last channel is shown; with no
     ' channels, -1 means there is no current record.
-    If IndexToReload < VariabiliLocali.DatasetPrincipale.Tables("Channels").Rows.Count Then
+    If IndexToReload < DeviceDataSet.Tables("Channels").Rows.Count Then
       VisualizzaCanale(IndexToReload, False)
-    ElseIf VariabiliLocali.DatasetPrincipale.Tables("Channels").Rows.Count > 0 Then
-      VisualizzaCanale(VariabiliLocali.DatasetPrincipale.Tables("Channels").Rows.Count - 1, False)
+    ElseIf DeviceDataSet.Tables("Channels").Rows.Count > 0 Then
+      VisualizzaCanale(DeviceDataSet.Tables("Channels").Rows.Count - 1, False)
     Else
       IndiceRecordCanaleCorrenteBase0 = -1
     End If
@@ -348,7 +348,7 @@ Partial Public Class ChannelsControl
 #Region "Group"
 
   Private Sub CHANNELS_AggiungiLinkAGruppo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CHANNELS_AggiungiLinkAGruppo.Click
-    If VariabiliLocali.DatasetPrincipale.Tables("Channels").Rows.Count > 0 Then
+    If DeviceDataSet.Tables("Channels").Rows.Count > 0 Then
       If CHANNELS_AvailableGroups.Rows.Count > 0 Then
         If CHANNELS_AvailableGroups.SelectedRows.Count = 1 Then
           Dim ID_Group As String = CType(CHANNELS_AvailableGroups.SelectedRows(0).Cells("ID").Value, String)
@@ -374,7 +374,7 @@ Partial Public Class ChannelsControl
   End Sub
 
   Private Sub CHANNELS_eliminaLinkAGruppo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CHANNELS_eliminaLinkAGruppo.Click
-    If VariabiliLocali.DatasetPrincipale.Tables("Channels").Rows.Count > 0 Then
+    If DeviceDataSet.Tables("Channels").Rows.Count > 0 Then
       If CHANNELS_Groups.Rows.Count > 0 Then
         If CHANNELS_Groups.SelectedCells.Count > 0 Then
           RiportaValoriControlliSuDataRow(CHANNELS_ALL)

@@ -109,16 +109,16 @@ Partial Public Class ChannelsControl
             sItem = GetMenuItem(dllLanguagesDataSet, "frmDeviceEditor", StringaLingua, "LISTCORRTDTB" & CStr(nItem).Trim, "", Nothing, Trovato)
         Loop
 
-        ChannelsNavigator_DeleteItem.ToolTipText = DESCR("frmDeviceEditor", "BUTTON_COMMON_DELETE", Nothing)
-        ChannelsNavigator_AddNewItem.ToolTipText = DESCR("frmDeviceEditor", "BUTTON_CHANNEL_APPEND", Nothing)
-        ChannelsNavigator_Inherits.ToolTipText = DESCR("frmDeviceEditor", "BUTTON_COMMON_INHERITS", Nothing)
-        ChannelsNavigator_CompleteWithDevice.ToolTipText = DESCR("frmDeviceEditor", "BUTTON_COMMON_ADD_FROM_ANOTHER_DEVICE", Nothing)
-        ChannelsNavigator_Validazione.ToolTipText = DESCR("frmDeviceEditor", "CMD31", Nothing)
-        ChannelsNavigator_TSSizeChecker.ToolTipText = DESCR("frmDeviceEditor", "BUTTON_CHANNEL_SIZECHECKER", Nothing)
-        ChannelsNavigator_Links.ToolTipText = DESCR("frmDeviceEditor", "BUTTON_COMMON_LINKS", Nothing)
-        cerca.ToolTipText = DESCR("frmDeviceEditor", "TXT35", Nothing)
+        ChannelsNavigator_DeleteItem.ToolTipText = GetLangItem("frmDeviceEditor", "BUTTON_COMMON_DELETE", Nothing)
+        ChannelsNavigator_AddNewItem.ToolTipText = GetLangItem("frmDeviceEditor", "BUTTON_CHANNEL_APPEND", Nothing)
+        ChannelsNavigator_Inherits.ToolTipText = GetLangItem("frmDeviceEditor", "BUTTON_COMMON_INHERITS", Nothing)
+        ChannelsNavigator_CompleteWithDevice.ToolTipText = GetLangItem("frmDeviceEditor", "BUTTON_COMMON_ADD_FROM_ANOTHER_DEVICE", Nothing)
+        ChannelsNavigator_Validazione.ToolTipText = GetLangItem("frmDeviceEditor", "CMD31", Nothing)
+        ChannelsNavigator_TSSizeChecker.ToolTipText = GetLangItem("frmDeviceEditor", "BUTTON_CHANNEL_SIZECHECKER", Nothing)
+        ChannelsNavigator_Links.ToolTipText = GetLangItem("frmDeviceEditor", "BUTTON_COMMON_LINKS", Nothing)
+        cerca.ToolTipText = GetLangItem("frmDeviceEditor", "TXT35", Nothing)
 
-        ChannelsBar.Init(DESCR("frmDeviceEditor", "LABEL_CH_PROPERTYMAINBAND", Nothing), 1.0F, TemaGrafico)
+        ChannelsBar.Init(GetLangItem("frmDeviceEditor", "LABEL_CH_PROPERTYMAINBAND", Nothing), 1.0F, TemaGrafico)
 
         ' Group keys 0 to 7 follow the order in which groups are built. Item keys are numbered in
         ' tens per group (main below 10, names 15 to 17, engineering 20s, display 30s, logger 40s,
@@ -127,20 +127,20 @@ Partial Public Class ChannelsControl
         Dim MainGroupItemsDictionary As New Dictionary(Of Integer, propertyItem)
 
         With MainGroupItemsDictionary
-            .Add(0, New propertyItem("FactoryName", DESCR("frmDeviceEditor", "LABEL_CH_FACTORYNAME", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, String.Empty, Nothing, Not ModalitaAvanzata, True, ChannelsBar.EnabledControlForeColor))
+            .Add(0, New propertyItem("FactoryName", GetLangItem("frmDeviceEditor", "LABEL_CH_FACTORYNAME", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, String.Empty, Nothing, Not ModalitaAvanzata, True, ChannelsBar.EnabledControlForeColor))
             ' Address and TabAdr get opposite values in the same argument slot. Exactly one of the
             ' two gets True, depending on ModalitaAvanzata.
-            .Add(1, New propertyItem("Address", DESCR("frmDeviceEditor", "LABEL_CH_ADDRESS", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LabelBox, Nothing, String.Empty, Nothing, False, ModalitaAvanzata, ChannelsBar.EnabledControlForeColor))
-            .Add(2, New propertyItem("TabAdr", DESCR("frmDeviceEditor", "LABEL_CH_INDEX", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LabelBox, Nothing, String.Empty, Nothing, True, Not ModalitaAvanzata, ChannelsBar.EnabledControlForeColor))
+            .Add(1, New propertyItem("Address", GetLangItem("frmDeviceEditor", "LABEL_CH_ADDRESS", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LabelBox, Nothing, String.Empty, Nothing, False, ModalitaAvanzata, ChannelsBar.EnabledControlForeColor))
+            .Add(2, New propertyItem("TabAdr", GetLangItem("frmDeviceEditor", "LABEL_CH_INDEX", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LabelBox, Nothing, String.Empty, Nothing, True, Not ModalitaAvanzata, ChannelsBar.EnabledControlForeColor))
             ' These bounds are passed to the NByte item as its minimum and maximum, limiting the
             ' value to 1 through 255.
             Dim minA As Double = 1
             Dim maxA As Double = 255
-            .Add(5, New propertyItem("NByte", DESCR("frmDeviceEditor", "LABEL_CH_NBYTE", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, String.Empty, Nothing, Not ModalitaAvanzata, True, ChannelsBar.EnabledControlForeColor, , , minA, maxA))
-            .Add(7, New propertyItem("UseMaxSize", DESCR("frmDeviceEditor", "LABEL_X_USEMAXSIZE", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False, Nothing, True))
-            .Add(8, New propertyItem("Signed", DESCR("frmDeviceEditor", "LABEL_CH_SIGNED", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False, Nothing, False, ModalitaAvanzata))
-            .Add(9, New propertyItem("Float", DESCR("frmDeviceEditor", "LABEL_CH_FLOAT", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False, Nothing, False, ModalitaAvanzata))
-            NewGroups.Add(0, New propertyGroup(DESCR("frmDeviceEditor", "LABEL_CH_MAINPROPERTYGROUP", Nothing), MainGroupItemsDictionary))
+            .Add(5, New propertyItem("NByte", GetLangItem("frmDeviceEditor", "LABEL_CH_NBYTE", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, String.Empty, Nothing, Not ModalitaAvanzata, True, ChannelsBar.EnabledControlForeColor, , , minA, maxA))
+            .Add(7, New propertyItem("UseMaxSize", GetLangItem("frmDeviceEditor", "LABEL_X_USEMAXSIZE", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False, Nothing, True))
+            .Add(8, New propertyItem("Signed", GetLangItem("frmDeviceEditor", "LABEL_CH_SIGNED", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False, Nothing, False, ModalitaAvanzata))
+            .Add(9, New propertyItem("Float", GetLangItem("frmDeviceEditor", "LABEL_CH_FLOAT", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False, Nothing, False, ModalitaAvanzata))
+            NewGroups.Add(0, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_MAINPROPERTYGROUP", Nothing), MainGroupItemsDictionary))
         End With
 
         Dim NamesGroupItemsDictionary As New Dictionary(Of Integer, propertyItem)
@@ -148,10 +148,10 @@ Partial Public Class ChannelsControl
         With NamesGroupItemsDictionary
             ' Str puts a leading space before a non-negative number, so Trim is required. For
             ' example, language 2 gives "VarNameL2", not "VarNameL 2".
-            .Add(15, New propertyItem("VarNameL" & Trim(Str(CurrentLanguage_Channel)), DESCR("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox))
-            .Add(16, New propertyItem("DescL" & Trim(Str(CurrentLanguage_Channel)), DESCR("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox))
-            .Add(17, New propertyItem("ASAPName", DESCR("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, String.Empty, Nothing, Asap3Abilitato, Asap3Abilitato))
-            NewGroups.Add(1, New propertyGroup(DESCR("frmDeviceEditor", "LABEL_CH_NAMESPROPERTYGROUP", Nothing), NamesGroupItemsDictionary))
+            .Add(15, New propertyItem("VarNameL" & Trim(Str(CurrentLanguage_Channel)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox))
+            .Add(16, New propertyItem("DescL" & Trim(Str(CurrentLanguage_Channel)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox))
+            .Add(17, New propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, String.Empty, Nothing, Asap3Abilitato, Asap3Abilitato))
+            NewGroups.Add(1, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NAMESPROPERTYGROUP", Nothing), NamesGroupItemsDictionary))
         End With
 
         Dim EngGroupItemsDictionary As New Dictionary(Of Integer, propertyItem)
@@ -172,18 +172,18 @@ Partial Public Class ChannelsControl
         ScalingIDSearchBar.Edit.Visible = True
         ScalingIDSearchBar.Select.Visible = True
         'Init Tooltip
-        ToolTip1.SetToolTip(ScalingIDSearchBar.Edit, DESCR("frmDeviceEditor", "BUTTON_COMMON_GO_TO_SCALING_FORMULA", Nothing))
-        ToolTip1.SetToolTip(ScalingIDSearchBar.Select, DESCR("frmDeviceEditor", "BUTTON_COMMON_SCALING_LIST", Nothing))
+        ToolTip1.SetToolTip(ScalingIDSearchBar.Edit, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_GO_TO_SCALING_FORMULA", Nothing))
+        ToolTip1.SetToolTip(ScalingIDSearchBar.Select, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_SCALING_LIST", Nothing))
 
         With EngGroupItemsDictionary
-            .Add(20, New propertyItem("Channel_ScalingID", DESCR("frmDeviceEditor", "LABEL_CH_SCALINGID", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CustomControl, ScalingIDSearchBar, Nothing))
-            .Add(21, New propertyItem("Min", DESCR("frmDeviceEditor", "LABEL_CH_MINVAL", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LabelBox, Nothing, String.Empty, Nothing, False, True, ChannelsBar.EnabledControlForeColor))
-            .Add(22, New propertyItem("MinGraph", DESCR("frmDeviceEditor", "LABEL_CH_MINCUST", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox))
-            .Add(23, New propertyItem("CanDatiDefault_Scalato", DESCR("frmDeviceEditor", "TXT27", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox))
-            .Add(24, New propertyItem("WriteDefaultValueIfDisabled", DESCR("frmDeviceEditor", "LABEL_CH_WRITEDEFAULTVALUEIFDISABLED", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False))
-            .Add(25, New propertyItem("MaxGraph", DESCR("frmDeviceEditor", "LABEL_CH_MAXCUST", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox))
-            .Add(26, New propertyItem("Max", DESCR("frmDeviceEditor", "LABEL_CH_MAXVAL", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LabelBox, Nothing, String.Empty, Nothing, False, True, ChannelsBar.EnabledControlForeColor))
-            NewGroups.Add(2, New propertyGroup(DESCR("frmDeviceEditor", "LABEL_CH_ENGPROPERTYGROUP", Nothing), EngGroupItemsDictionary))
+            .Add(20, New propertyItem("Channel_ScalingID", GetLangItem("frmDeviceEditor", "LABEL_CH_SCALINGID", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CustomControl, ScalingIDSearchBar, Nothing))
+            .Add(21, New propertyItem("Min", GetLangItem("frmDeviceEditor", "LABEL_CH_MINVAL", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LabelBox, Nothing, String.Empty, Nothing, False, True, ChannelsBar.EnabledControlForeColor))
+            .Add(22, New propertyItem("MinGraph", GetLangItem("frmDeviceEditor", "LABEL_CH_MINCUST", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox))
+            .Add(23, New propertyItem("CanDatiDefault_Scalato", GetLangItem("frmDeviceEditor", "TXT27", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox))
+            .Add(24, New propertyItem("WriteDefaultValueIfDisabled", GetLangItem("frmDeviceEditor", "LABEL_CH_WRITEDEFAULTVALUEIFDISABLED", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False))
+            .Add(25, New propertyItem("MaxGraph", GetLangItem("frmDeviceEditor", "LABEL_CH_MAXCUST", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox))
+            .Add(26, New propertyItem("Max", GetLangItem("frmDeviceEditor", "LABEL_CH_MAXVAL", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LabelBox, Nothing, String.Empty, Nothing, False, True, ChannelsBar.EnabledControlForeColor))
+            NewGroups.Add(2, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_ENGPROPERTYGROUP", Nothing), EngGroupItemsDictionary))
         End With
 
         Dim UIGroupItemsDictionary As New Dictionary(Of Integer, propertyItem)
@@ -191,20 +191,20 @@ Partial Public Class ChannelsControl
         With UIGroupItemsDictionary
             ' Each drop-down receives the list instance itself, so lists filled above must be
             ' complete before this point.
-            .Add(30, New propertyItem("SelDataType", DESCR("frmDeviceEditor", "TXT26", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox_DropDown, Nothing, String.Empty, ListaTipiDatoBase0))
-            .Add(32, New propertyItem("SelConvType", DESCR("frmDeviceEditor", "TXT28", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox_DropDown, Nothing, String.Empty, ListaConversioniBase0))
-            .Add(33, New propertyItem("Format", DESCR("frmDeviceEditor", "TXT24", Nothing)))
-            .Add(34, New propertyItem("Unit", DESCR("frmDeviceEditor", "TXT25", Nothing)))
-            .Add(35, New propertyItem("ListaCorrezioni", DESCR("frmDeviceEditor", "LABEL_CH_CORRECTION", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox_DropDown, Nothing, String.Empty, ListaCorrezioniBase0))
-            NewGroups.Add(3, New propertyGroup(DESCR("frmDeviceEditor", "LABEL_CH_UIPROPERTYGROUP", Nothing), UIGroupItemsDictionary))
+            .Add(30, New propertyItem("SelDataType", GetLangItem("frmDeviceEditor", "TXT26", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox_DropDown, Nothing, String.Empty, ListaTipiDatoBase0))
+            .Add(32, New propertyItem("SelConvType", GetLangItem("frmDeviceEditor", "TXT28", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox_DropDown, Nothing, String.Empty, ListaConversioniBase0))
+            .Add(33, New propertyItem("Format", GetLangItem("frmDeviceEditor", "TXT24", Nothing)))
+            .Add(34, New propertyItem("Unit", GetLangItem("frmDeviceEditor", "TXT25", Nothing)))
+            .Add(35, New propertyItem("ListaCorrezioni", GetLangItem("frmDeviceEditor", "LABEL_CH_CORRECTION", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox_DropDown, Nothing, String.Empty, ListaCorrezioniBase0))
+            NewGroups.Add(3, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_UIPROPERTYGROUP", Nothing), UIGroupItemsDictionary))
         End With
 
         Dim DataloggerGroupItemsDictionary As New Dictionary(Of Integer, propertyItem)
 
         With DataloggerGroupItemsDictionary
-            .Add(40, New propertyItem("Logger", DESCR("frmDeviceEditor", "LABEL_CH_DATALOGGERENABLE", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False))
-            .Add(41, New propertyItem("LoggerNBytes", DESCR("frmDeviceEditor", "TXT31", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox_DropDown, Nothing, String.Empty, NByte_Channel_Preload))
-            NewGroups.Add(4, New propertyGroup(DESCR("frmDeviceEditor", "LABEL_CH_DATALOGGERPROPERTYGROUP", Nothing), DataloggerGroupItemsDictionary))
+            .Add(40, New propertyItem("Logger", GetLangItem("frmDeviceEditor", "LABEL_CH_DATALOGGERENABLE", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False))
+            .Add(41, New propertyItem("LoggerNBytes", GetLangItem("frmDeviceEditor", "TXT31", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox_DropDown, Nothing, String.Empty, NByte_Channel_Preload))
+            NewGroups.Add(4, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_DATALOGGERPROPERTYGROUP", Nothing), DataloggerGroupItemsDictionary))
         End With
 
         Dim OnlineGroupItemsDictionary As New Dictionary(Of Integer, propertyItem)
@@ -212,23 +212,23 @@ Partial Public Class ChannelsControl
         With OnlineGroupItemsDictionary
             ' The three online entries have no column name and share the teal background with
             ' white text.
-            .Add(50, New propertyItem(String.Empty, DESCR("frmDeviceEditor", "TXT4", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LabelBox, Nothing, String.Empty, Nothing, False, True, Color.White, Color.FromArgb(255, 0, 128, 128)))
-            .Add(51, New propertyItem(String.Empty, DESCR("frmDeviceEditor", "TXT14", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LabelBox, Nothing, String.Empty, Nothing, False, True, Color.White, Color.FromArgb(255, 0, 128, 128)))
-            .Add(52, New propertyItem(String.Empty, DESCR("frmDeviceEditor", "TXT18", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LabelBox, Nothing, String.Empty, Nothing, False, True, Color.White, Color.FromArgb(255, 0, 128, 128)))
-            .Add(53, New propertyItem(String.Empty, String.Empty, Types.PROPERTYCONTROL_ITEMTYPE.ImageButton, Nothing, DESCR("frmDeviceEditor", "CMD15", Nothing), Nothing, True, True))
-            NewGroups.Add(5, New propertyGroup(DESCR("frmDeviceEditor", "LABEL_CH_ONLINEPROPERTYGROUP", Nothing), OnlineGroupItemsDictionary))
+            .Add(50, New propertyItem(String.Empty, GetLangItem("frmDeviceEditor", "TXT4", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LabelBox, Nothing, String.Empty, Nothing, False, True, Color.White, Color.FromArgb(255, 0, 128, 128)))
+            .Add(51, New propertyItem(String.Empty, GetLangItem("frmDeviceEditor", "TXT14", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LabelBox, Nothing, String.Empty, Nothing, False, True, Color.White, Color.FromArgb(255, 0, 128, 128)))
+            .Add(52, New propertyItem(String.Empty, GetLangItem("frmDeviceEditor", "TXT18", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LabelBox, Nothing, String.Empty, Nothing, False, True, Color.White, Color.FromArgb(255, 0, 128, 128)))
+            .Add(53, New propertyItem(String.Empty, String.Empty, Types.PROPERTYCONTROL_ITEMTYPE.ImageButton, Nothing, GetLangItem("frmDeviceEditor", "CMD15", Nothing), Nothing, True, True))
+            NewGroups.Add(5, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_ONLINEPROPERTYGROUP", Nothing), OnlineGroupItemsDictionary))
         End With
 
         Dim EVGroupItemsDictionary As New Dictionary(Of Integer, propertyItem)
 
         With EVGroupItemsDictionary
-            .Add(60, New propertyItem("Exportable", DESCR("frmDeviceEditor", "LABEL_C_EXPORTTOASAP2", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False))
-            .Add(61, New propertyItem("Open", DESCR("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False, Nothing, True, True, , , , , , DESCR("ToolTip", "OPENVARIABLE", Nothing)))
+            .Add(60, New propertyItem("Exportable", GetLangItem("frmDeviceEditor", "LABEL_C_EXPORTTOASAP2", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False))
+            .Add(61, New propertyItem("Open", GetLangItem("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False, Nothing, True, True, , , , , , GetLangItem("ToolTip", "OPENVARIABLE", Nothing)))
             ' Both conditions are evaluated because And does not short-circuit. So the "Channels"
             ' table must exist in DeviceDataSet even when COMPANY_007 is False, or the Columns
             ' lookup fails on Nothing.
-            .Add(62, New propertyItem("Oscilloscope", DESCR("frmDeviceEditor", "LABEL_C_OSCILLOSCOPE", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False, Nothing, True, COMPANY_007 And DeviceDataSet.Tables("Channels").Columns.Contains("Oscilloscope")))
-            NewGroups.Add(6, New propertyGroup(DESCR("frmDeviceEditor", "LABEL_CH_EVPROPERTYGROUP", Nothing), EVGroupItemsDictionary))
+            .Add(62, New propertyItem("Oscilloscope", GetLangItem("frmDeviceEditor", "LABEL_C_OSCILLOSCOPE", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False, Nothing, True, COMPANY_007 And DeviceDataSet.Tables("Channels").Columns.Contains("Oscilloscope")))
+            NewGroups.Add(6, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_EVPROPERTYGROUP", Nothing), EVGroupItemsDictionary))
         End With
 
         Dim NOTESGroupItemsDictionary As New Dictionary(Of Integer, propertyItem)
@@ -238,8 +238,8 @@ Partial Public Class ChannelsControl
         End With
         ' The final argument is ten times the scaled font size. For example, a 9-point font at
         ' scale 1.0 gives 90.
-        NOTESGroupItemsDictionary.Add(70, New propertyItem("Notes", DESCR("frmDeviceEditor", "LABEL_C_NOTES", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CustomControl, NotesTextBOX, String.Empty, Nothing, True, True, Nothing, Nothing, NotesTextBOX.Font.Size * 10))
-        NewGroups.Add(7, New propertyGroup(DESCR("frmDeviceEditor", "LABEL_CH_NOTESGROUP", Nothing), NOTESGroupItemsDictionary))
+        NOTESGroupItemsDictionary.Add(70, New propertyItem("Notes", GetLangItem("frmDeviceEditor", "LABEL_C_NOTES", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CustomControl, NotesTextBOX, String.Empty, Nothing, True, True, Nothing, Nothing, NotesTextBOX.Font.Size * 10))
+        NewGroups.Add(7, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NOTESGROUP", Nothing), NOTESGroupItemsDictionary))
 
         ChannelsBar.AddGroups(NewGroups)
 

@@ -15,11 +15,11 @@ Partial Public Class ChannelsControl
 
         Dim CanaliInListaModificatiNelFiltroOK As Boolean = False
 
-        If DBDati.Tables("Channels").Rows.Count = 0 Then
+        If DeviceDataSet.Tables("Channels").Rows.Count = 0 Then
             Exit Sub
         End If
 
-        If Form1.ChannelsControlObject.CHANNELS_ALL.SelectedCells.Count = 0 Then
+        If frmDeviceEditor.ChannelsControlObject.CHANNELS_ALL.SelectedCells.Count = 0 Then
             Exit Sub
         End If
         Dim fp As Integer
@@ -29,17 +29,17 @@ Partial Public Class ChannelsControl
         ' Several cells of one row can be selected, so each row index is kept once. The TabAdr of
         ' each selected row is collected so those channels are removed from the list of possible
         ' sources.
-        For k As Integer = 0 To Form1.ChannelsControlObject.CHANNELS_ALL.SelectedCells.Count - 1
+        For k As Integer = 0 To frmDeviceEditor.ChannelsControlObject.CHANNELS_ALL.SelectedCells.Count - 1
             Dim ir As Integer
             Dim Addr As Integer
 
             ' Grid row indices are later used directly as indices into the DBDati Channels rows,
             ' so grid order and table order must match.
-            If Not RigheSelezionate.Contains(Form1.ChannelsControlObject.CHANNELS_ALL.SelectedCells(k).RowIndex) Then
-                ir = Form1.ChannelsControlObject.CHANNELS_ALL.SelectedCells(k).RowIndex
+            If Not RigheSelezionate.Contains(frmDeviceEditor.ChannelsControlObject.CHANNELS_ALL.SelectedCells(k).RowIndex) Then
+                ir = frmDeviceEditor.ChannelsControlObject.CHANNELS_ALL.SelectedCells(k).RowIndex
                 RigheSelezionate.Add(ir)
 
-                Addr = Form1.ChannelsControlObject.CHANNELS_ALL.Rows(ir).Cells("TabAdr").Value
+                Addr = frmDeviceEditor.ChannelsControlObject.CHANNELS_ALL.Rows(ir).Cells("TabAdr").Value
                 RigheRimosse.Add(Addr)
             End If
         Next
@@ -61,12 +61,12 @@ Partial Public Class ChannelsControl
         FormListEridita = New FrmListaOggettiDaEreditare
 
         Call EvneZa.Carico_lingua_form(typeDB, typeLanguage_Load, FormListEridita, "frmListaStringhePlain", True)
-        FormListEridita.Text = ibl("frmDeviceEditor", "LISTTITLE_SOURCE", Nothing)
+        FormListEridita.Text = GetLangItem("frmDeviceEditor", "LISTTITLE_SOURCE", Nothing)
 
         FormListEridita.My_FieldList = New DataTable
         ' A copy is used, so deleting entries from the field list does not touch the shared field
         ' settings table.
-        FormListEridita.My_FieldList = Form1.DBDati.Tables("Channels_FieldSettings").Copy
+        FormListEridita.My_FieldList = DeviceDataSet.Tables("Channels_FieldSettings").Copy
 
         FormListEridita.My_FieldList.Columns.Add("TranslatedName", Type.GetType("System.String"))
         For Each Rowq As DataRow In FormListEridita.My_FieldList.Rows
@@ -79,7 +79,7 @@ Partial Public Class ChannelsControl
         Do
             Dim DeleteColumn As Boolean = False
             For Each Rowq As DataRow In FormListEridita.My_FieldList.Rows
-                If DBDati.Tables("Channels").Columns.Contains(Rowq("Name")) = False Then
+                If DeviceDataSet.Tables("Channels").Columns.Contains(Rowq("Name")) = False Then
                     Rowq.Delete()
                     DeleteColumn = True
                     Exit For
@@ -119,11 +119,11 @@ Partial Public Class ChannelsControl
             Dim UsaMaxSize As Boolean = False
             ' UseMaxSize stays available only when both columns exist and every selected row has
             ' IsArray set. A single non-array row hides it.
-            If DBDati.Tables("Channels").Columns.Contains("IsArray") And DBDati.Tables("Channels").Columns.Contains("UseMaxSize") Then
+            If DeviceDataSet.Tables("Channels").Columns.Contains("IsArray") And DeviceDataSet.Tables("Channels").Columns.Contains("UseMaxSize") Then
                 UsaMaxSize = True
                 For i As Integer = 0 To RigheSelezionate.Count - 1
                     Dim indiceRow As Integer = RigheSelezionate(i)
-                    If CBool(DBDati.Tables("Channels").Rows(indiceRow)("IsArray")) = False Then
+                    If CBool(DeviceDataSet.Tables("Channels").Rows(indiceRow)("IsArray")) = False Then
                         UsaMaxSize = False
                         Exit For
                     End If
@@ -183,12 +183,12 @@ Partial Public Class ChannelsControl
         ' Three rows by two columns: the field-table column name, then its translated header.
         ReDim FormListEridita.My_FieldColumnNamesToShow(2, 1)
         FormListEridita.My_FieldColumnNamesToShow(0, 0) = "Inheritable"
-        FormListEridita.My_FieldColumnNamesToShow(0, 1) = ibl("frmDeviceEditor", "LIST_FIELDLIST_INHERITABLE", Nothing)
+        FormListEridita.My_FieldColumnNamesToShow(0, 1) = GetLangItem("frmDeviceEditor", "LIST_FIELDLIST_INHERITABLE", Nothing)
 
         FormListEridita.My_FieldColumnNamesToShow(1, 0) = "TranslatedName"
-        FormListEridita.My_FieldColumnNamesToShow(1, 1) = ibl("frmDeviceEditor", "LIST_FIELDLIST_FIELDNAME", Nothing)
+        FormListEridita.My_FieldColumnNamesToShow(1, 1) = GetLangItem("frmDeviceEditor", "LIST_FIELDLIST_FIELDNAME", Nothing)
         FormListEridita.My_FieldColumnNamesToShow(2, 0) = "Content"
-        FormListEridita.My_FieldColumnNamesToShow(2, 1) = ibl("frmDeviceEditor", "LIST_FIELDLIST_CONTENT", Nothing)
+        FormListEridita.My_FieldColumnNamesToShow(2, 1) = GetLangItem("frmDeviceEditor", "LIST_FIELDLIST_CONTENT", Nothing)
 
         Call FormListEridita.CaricaCampi()
 
@@ -213,7 +213,7 @@ Partial Public Class ChannelsControl
 
         FormListEridita.My_VariableListRowfilter = ""
         ' The copy is filtered and pruned, so DBDati keeps all its rows.
-        FormListEridita.My_List = DBDati.Tables("Channels").Copy
+        FormListEridita.My_List = DeviceDataSet.Tables("Channels").Copy
 
         Call CalneZa.DataSetUtilitiesModule.DataTableSelect(FormListEridita.My_List, FiltroRicerca)
 
@@ -261,7 +261,7 @@ Partial Public Class ChannelsControl
 
         AvoidSelectedIndexChanged = True
 
-        FormListEridita.ShowDialog(Form1)
+        FormListEridita.ShowDialog(frmDeviceEditor)
 
         AvoidSelectedIndexChanged = ST
 
@@ -282,7 +282,7 @@ Partial Public Class ChannelsControl
                 ' Single quotes are doubled for the filter syntax, so a name a'b becomes 'a''b'.
                 FiltroS = "(FactoryName = '" & CStr(FormListEridita.My_Record(0)("FactoryName")).Replace("'", "''") & "') AND (Validated=true)"
 
-                NuoveRigheSelezionate = DBDati.Tables("Channels").Select(FiltroS)
+                NuoveRigheSelezionate = DeviceDataSet.Tables("Channels").Select(FiltroS)
 
                 Call RiduciRigheInBaseACase2(NuoveRigheSelezionate, "FactoryName", FormListEridita.My_Record(0)("FactoryName"), True)
 
@@ -298,7 +298,7 @@ Partial Public Class ChannelsControl
 
                 FiltroS = "TabAdr=" & CStr(FormListEridita.My_Record(0)("Tabadr"))
 
-                NuoveRigheSelezionate = DBDati.Tables("Channels").Select(FiltroS)
+                NuoveRigheSelezionate = DeviceDataSet.Tables("Channels").Select(FiltroS)
             End If
         Else
             'Se sorgente viene cancellata (non dovrebbe succedere, non è possibile dalla lista)
@@ -312,7 +312,7 @@ Partial Public Class ChannelsControl
             For i As Integer = 0 To RigheSelezionate.Count - 1
                 Dim indiceRow As Integer = RigheSelezionate(i)
 
-                For Each Column As DataColumn In DBDati.Tables("Channels").Columns
+                For Each Column As DataColumn In DeviceDataSet.Tables("Channels").Columns
                     ' Any column whose name contains "TabAdr" is never copied, so each target
                     ' keeps its own address. Other columns are copied only if they are still in
                     ' the pruned field list and CampoEreditabile allows them.
@@ -327,7 +327,7 @@ Partial Public Class ChannelsControl
                         Next
 
                         If ColumnExists = True And CampoEreditabile("Channels", Column.ColumnName) = True Then
-                            DBDati.Tables("Channels").Rows(indiceRow)(Column) = NuoveRigheSelezionate(0)(Column)
+                            DeviceDataSet.Tables("Channels").Rows(indiceRow)(Column) = NuoveRigheSelezionate(0)(Column)
                         End If
                     End If
                 Next
@@ -337,10 +337,10 @@ Partial Public Class ChannelsControl
                 ' After the raw copy, derived state is rebuilt for each row.
                 ' AggiornaStatoRigaCanale uses the CampiAggiornati flag set by AllineaCampiELF, so
                 ' these two calls must stay in this order.
-                Call ValidatoDiConseguenzaAutomatica(True, DBDati.Tables("Channels").Rows(indiceRow), DBDati, False)
+                Call ValidatoDiConseguenzaAutomatica(True, DeviceDataSet.Tables("Channels").Rows(indiceRow), DeviceDataSet, False)
 
-                Call AllineaCampiELF(ModalitaELF, DBDati.Tables("Channels").Rows(indiceRow), CampiAggiornati)
-                Call AggiornaStatoRigaCanale(DBDati.Tables("Channels").Rows(indiceRow), CampiAggiornati)
+                Call AllineaCampiELF(ModalitaELF, DeviceDataSet.Tables("Channels").Rows(indiceRow), CampiAggiornati)
+                Call AggiornaStatoRigaCanale(DeviceDataSet.Tables("Channels").Rows(indiceRow), CampiAggiornati)
 
             Next
             Call DisabilitaEventiGriglia(True)
@@ -351,7 +351,7 @@ Partial Public Class ChannelsControl
             ST2 = ImpostaAvoidModifySelectedGridRows(True)
 
             ' Commits the copied values, and every row returns to Unchanged state.
-            DBDati.Tables("Channels").AcceptChanges()
+            DeviceDataSet.Tables("Channels").AcceptChanges()
 
             Call ImpostaAvoidModifySelectedGridRows(ST2)
         End If
@@ -397,8 +397,8 @@ Partial Public Class ChannelsControl
     ''' </summary>
     Private Sub AggiornaFormatoCanale()
 
-        If IsDBNull(DBDati.Tables("Channels").Rows(Form1.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Format")) = False Then
-            Form1.ChannelsControlObject.ChannelsBar.ChangeItem(33, Nothing, CStr(DBDati.Tables("Channels").Rows(Form1.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Format")), Nothing, True, True, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+        If IsDBNull(DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Format")) = False Then
+            frmDeviceEditor.ChannelsControlObject.ChannelsBar.ChangeItem(33, Nothing, CStr(DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Format")), Nothing, True, True, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
         End If
 
     End Sub
@@ -409,37 +409,37 @@ Partial Public Class ChannelsControl
     ''' </summary>
     Private Sub AggiornaLimitiCanale()
 
-        If IsDBNull(DBDati.Tables("Channels").Rows(Form1.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("MinGraph")) = False Then
+        If IsDBNull(DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("MinGraph")) = False Then
 
         Else
-            DBDati.Tables("Channels").Rows(Form1.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("MinGraph") = 0
+            DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("MinGraph") = 0
 
         End If
-        Form1.ChannelsControlObject.ChannelsBar.ChangeItem(22, Nothing, CStr(DBDati.Tables("Channels").Rows(Form1.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("MinGraph")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+        frmDeviceEditor.ChannelsControlObject.ChannelsBar.ChangeItem(22, Nothing, CStr(DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("MinGraph")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
 
-        If IsDBNull(DBDati.Tables("Channels").Rows(Form1.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("MaxGraph")) = False Then
+        If IsDBNull(DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("MaxGraph")) = False Then
 
         Else
-            DBDati.Tables("Channels").Rows(Form1.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("MaxGraph") = 0
+            DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("MaxGraph") = 0
 
         End If
-        Form1.ChannelsControlObject.ChannelsBar.ChangeItem(25, Nothing, CStr(DBDati.Tables("Channels").Rows(Form1.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("MaxGraph")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+        frmDeviceEditor.ChannelsControlObject.ChannelsBar.ChangeItem(25, Nothing, CStr(DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("MaxGraph")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
 
-        If IsDBNull(DBDati.Tables("Channels").Rows(Form1.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Min")) = False Then
+        If IsDBNull(DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Min")) = False Then
 
         Else
-            DBDati.Tables("Channels").Rows(Form1.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Min") = 0
+            DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Min") = 0
 
         End If
-        Form1.ChannelsControlObject.ChannelsBar.ChangeItem(21, Nothing, CStr(DBDati.Tables("Channels").Rows(Form1.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Min")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+        frmDeviceEditor.ChannelsControlObject.ChannelsBar.ChangeItem(21, Nothing, CStr(DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Min")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
 
-        If IsDBNull(DBDati.Tables("Channels").Rows(Form1.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Max")) = False Then
+        If IsDBNull(DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Max")) = False Then
 
         Else
-            DBDati.Tables("Channels").Rows(Form1.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Max") = 0
+            DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Max") = 0
 
         End If
-        Form1.ChannelsControlObject.ChannelsBar.ChangeItem(26, Nothing, CStr(DBDati.Tables("Channels").Rows(Form1.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Max")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+        frmDeviceEditor.ChannelsControlObject.ChannelsBar.ChangeItem(26, Nothing, CStr(DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Max")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
 
     End Sub
 

@@ -222,11 +222,11 @@ Partial Friend Class frmDeviceEditor
 
     Private Sub ExpertMode_Click(ByVal e As Object, ByVal m As System.EventArgs) Handles ExpertMode.Click
         If ExpertModeActive Then
-            ExpertMode.Text = GetResString(Me.Name, "BUTTON_EXPERTMODE_OFF", Nothing) 'DisattivaExpert Mode
+            ExpertMode.Text = GetLangItem(Me.Name, "BUTTON_EXPERTMODE_OFF", Nothing) 'DisattivaExpert Mode
             ExpertMode.Image = My.Resources.glasses_disable
             ExpertModeActive = False
         Else
-            ExpertMode.Text = GetResString(Me.Name, "BUTTON_EXPERTMODE_ON", Nothing) 'AttivaExpert Mode
+            ExpertMode.Text = GetLangItem(Me.Name, "BUTTON_EXPERTMODE_ON", Nothing) 'AttivaExpert Mode
             ExpertMode.Image = My.Resources.glasses
 
             ExpertModeActive = True

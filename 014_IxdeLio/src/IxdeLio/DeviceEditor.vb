@@ -62,8 +62,8 @@ Partial Friend Class frmDeviceEditor
 		If BitRateKer.SelectedIndex >= 0 Then
 			' Without a Line_Kernel column the line is treated as CAN. Row 0 of
 			' CommunicationLineSettings must exist.
-			If DeviceData.DeviceDataSet.Tables("CommunicationLineSettings").Columns.Contains("Line_Kernel") Then
-				treeActLine = DeviceData.DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("Line_Kernel")
+			If DeviceDataSet.Tables("CommunicationLineSettings").Columns.Contains("Line_Kernel") Then
+				treeActLine = DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("Line_Kernel")
 			End If
 			
 			Select Case treeActLine
@@ -100,15 +100,15 @@ Partial Friend Class frmDeviceEditor
 					End If
 			End Select
 
-			If DeviceData.DeviceDataSet.Tables("CommunicationLineSettings").Columns.Contains("BitRate_Kernel") Then
+			If DeviceDataSet.Tables("CommunicationLineSettings").Columns.Contains("BitRate_Kernel") Then
 				' The rates are compared as text, so the data set and generation state change only
 				' when the rate really differs.
-				If CStr(DeviceData.DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("BitRate_Kernel")) <> CStr(bitRate) Then
+				If CStr(DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("BitRate_Kernel")) <> CStr(bitRate) Then
 					
-					DeviceData.DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("BitRate_Kernel") = CStr(bitRate)
+					DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("BitRate_Kernel") = CStr(bitRate)
 					' BitRate_Kernel is set first because the calculation is handed the whole data
 					' set after that write.
-					DeviceData.DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("Applied_BitRate_Kernel") = CStr(AppSettings.DataHelper.Applied_BitRate_Kernel_Calculation(DeviceData.DeviceDataSet))
+					DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("Applied_BitRate_Kernel") = CStr(AppSettings.DataHelper.Applied_BitRate_Kernel_Calculation(DeviceDataSet))
 					EditorControl.UpdateGenerationStartStop()
 					
 					DataViewWriter.SET_WriteDataView(DeviceData.DeviceDataView, writeResult)
@@ -118,11 +118,11 @@ Partial Friend Class frmDeviceEditor
 			' CANLineSettings copies the kernel rate only for CAN and Ethernet lines. K-line rates
 			' are never written to it.
 			If treeActLine = "CAN" OrElse treeActLine = "ETHERNET" Then
-				If DeviceData.DeviceDataSet.Tables.Contains("CANLineSettings") Then
-					If DeviceData.DeviceDataSet.Tables("CANLineSettings").Columns.Contains("BitRate_Kernel") Then
-						If CStr(DeviceData.DeviceDataSet.Tables("CANLineSettings").Rows(0).Item("BitRate_Kernel")) <> CStr(bitRate) Then
+				If DeviceDataSet.Tables.Contains("CANLineSettings") Then
+					If DeviceDataSet.Tables("CANLineSettings").Columns.Contains("BitRate_Kernel") Then
+						If CStr(DeviceDataSet.Tables("CANLineSettings").Rows(0).Item("BitRate_Kernel")) <> CStr(bitRate) Then
 							
-							DeviceData.DeviceDataSet.Tables("CANLineSettings").Rows(0).Item("BitRate_Kernel") = CStr(bitRate)
+							DeviceDataSet.Tables("CANLineSettings").Rows(0).Item("BitRate_Kernel") = CStr(bitRate)
 							EditorControl.UpdateGenerationStartStop()
 							
 						End If
@@ -147,8 +147,8 @@ Partial Friend Class frmDeviceEditor
 		If BitRateApp.SelectedIndex >= 0 Then
 			' Without a Line column the line is treated as CAN. The rest follows
 			' UpdateKernelBitRate, using the application columns.
-			If DeviceData.DeviceDataSet.Tables("CommunicationLineSettings").Columns.Contains("Line") Then
-				treeActLine = DeviceData.DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("Line")
+			If DeviceDataSet.Tables("CommunicationLineSettings").Columns.Contains("Line") Then
+				treeActLine = DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("Line")
 			End If
 			
 			Select Case treeActLine
@@ -181,13 +181,13 @@ Partial Friend Class frmDeviceEditor
 					End If
 			End Select
 			
-			If DeviceData.DeviceDataSet.Tables("CommunicationLineSettings").Columns.Contains("BitRate") Then
-				If CStr(DeviceData.DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("BitRate")) <> CStr(bitRate) Then
+			If DeviceDataSet.Tables("CommunicationLineSettings").Columns.Contains("BitRate") Then
+				If CStr(DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("BitRate")) <> CStr(bitRate) Then
 					
-					DeviceData.DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("BitRate") = CStr(bitRate)
+					DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("BitRate") = CStr(bitRate)
 					' BitRate is stored before Applied_BitRate is calculated, for the same reason
 					' as in UpdateKernelBitRate.
-					DeviceData.DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("Applied_BitRate") = CStr(AppSettings.DataHelper.Applied_BitRate_Application_Calculation(DeviceData.DeviceDataSet))
+					DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("Applied_BitRate") = CStr(AppSettings.DataHelper.Applied_BitRate_Application_Calculation(DeviceDataSet))
 					
 					DataViewWriter.SET_WriteDataView(DeviceData.DeviceDataView, writeResult)
 					
@@ -198,11 +198,11 @@ Partial Friend Class frmDeviceEditor
 
 			'Update Line_App
 			If treeActLine = "CAN" OrElse treeActLine = "ETHERNET" Then
-				If DeviceData.DeviceDataSet.Tables.Contains("CANLineSettings") Then
-					If DeviceData.DeviceDataSet.Tables("CANLineSettings").Columns.Contains("BitRate") Then
-						If CStr(DeviceData.DeviceDataSet.Tables("CANLineSettings").Rows(0).Item("BitRate")) <> CStr(bitRate) Then
+				If DeviceDataSet.Tables.Contains("CANLineSettings") Then
+					If DeviceDataSet.Tables("CANLineSettings").Columns.Contains("BitRate") Then
+						If CStr(DeviceDataSet.Tables("CANLineSettings").Rows(0).Item("BitRate")) <> CStr(bitRate) Then
 							
-							DeviceData.DeviceDataSet.Tables("CANLineSettings").Rows(0).Item("BitRate") = CStr(bitRate)
+							DeviceDataSet.Tables("CANLineSettings").Rows(0).Item("BitRate") = CStr(bitRate)
 							EditorControl.UpdateGenerationStartStop()
 							
 						End If

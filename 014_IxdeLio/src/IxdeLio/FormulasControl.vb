@@ -217,16 +217,16 @@ Public Class FormulasControl
     Public Sub AggiornaListaFormulaCollegati()
         FormulaRelatedObjectsList.Rows.Clear()
         FormulaRelatedObjectsList.Columns.Clear()
-        FormulaRelatedObjectsList.Columns.Add("FactoryName", LANG_STRING("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing))
+        FormulaRelatedObjectsList.Columns.Add("FactoryName", GetLangItem("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing))
         FormulaRelatedObjectsList.Columns.Add("TableName", "")
         FormulaRelatedObjectsList.Columns("TableName").Visible = False
-        FormulaRelatedObjectsList.Columns.Add("TableTranslatedName", LANG_STRING("frmDeviceEditor", "LABEL_X_CONTAINERNAME", Nothing))
+        FormulaRelatedObjectsList.Columns.Add("TableTranslatedName", GetLangItem("frmDeviceEditor", "LABEL_X_CONTAINERNAME", Nothing))
         FormulaRelatedObjectsList.Columns.Add("DimensionIndex", "")
         FormulaRelatedObjectsList.Columns("DimensionIndex").ValueType = System.Type.GetType("System.Int16")
         FormulaRelatedObjectsList.Columns("DimensionIndex").Visible = False
         FormulaRelatedObjectsList.Columns.Add("DimensionIndexTranslatedName", "")
-        FormulaRelatedObjectsList.Columns.Add("Descriptor", LANG_STRING("frmDeviceEditor", "LABEL_X_DESCRIPTORNAME", Nothing))
-        FormulaRelatedObjectsList.Columns.Add("Offset", LANG_STRING("frmDeviceEditor", "LABEL_X_RELATIVEADDRESS", Nothing))
+        FormulaRelatedObjectsList.Columns.Add("Descriptor", GetLangItem("frmDeviceEditor", "LABEL_X_DESCRIPTORNAME", Nothing))
+        FormulaRelatedObjectsList.Columns.Add("Offset", GetLangItem("frmDeviceEditor", "LABEL_X_RELATIVEADDRESS", Nothing))
         ' The grid is hidden and column autosizing is off while rows are filled. Sizing is
         ' switched to AllCells once, at the end.
         FormulaRelatedObjectsList.Visible = False
@@ -268,22 +268,22 @@ Public Class FormulasControl
                                     ' name and the offset stay empty.
                                     Select Case R.TABLE_NAME
                                         Case "Channels"
-                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = LANG_STRING("frmDeviceEditor", "TAB_CHANNELS", Nothing)
+                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_CHANNELS", Nothing)
                                             FormulaRelatedObjectsList.Rows(i_inList).Cells("Offset").Value = R.TAB_ADRESS
                                         Case "CalibrationValues"
-                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = LANG_STRING("frmDeviceEditor", "TAB_VALUES", Nothing)
+                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_VALUES", Nothing)
                                             FormulaRelatedObjectsList.Rows(i_inList).Cells("Offset").Value = R.OffsetByte
                                         Case "CalibrationCurves"
-                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = LANG_STRING("frmDeviceEditor", "TAB_CURVES", Nothing)
+                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_CURVES", Nothing)
                                             FormulaRelatedObjectsList.Rows(i_inList).Cells("Offset").Value = R.OffsetByte
                                         Case "CalibrationMaps"
-                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = LANG_STRING("frmDeviceEditor", "TAB_MAPS", Nothing)
+                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_MAPS", Nothing)
                                             FormulaRelatedObjectsList.Rows(i_inList).Cells("Offset").Value = R.OffsetByte
                                         Case "CalibrationCuboids"
-                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = LANG_STRING("frmDeviceEditor", "TAB_CUBOIDS", Nothing)
+                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_CUBOIDS", Nothing)
                                             FormulaRelatedObjectsList.Rows(i_inList).Cells("Offset").Value = R.OffsetByte
                                         Case "CalibrationSharedAxes"
-                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = LANG_STRING("frmDeviceEditor", "TAB_SHAREDAXES", Nothing)
+                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_SHAREDAXES", Nothing)
                                             FormulaRelatedObjectsList.Rows(i_inList).Cells("Offset").Value = R.OffsetByte
                                         Case Else
                                     End Select
@@ -293,13 +293,13 @@ Public Class FormulasControl
                                     ' labels. Any other value leaves the name blank.
                                     Select Case R.DimensionIndex
                                         Case 0
-                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("DimensionIndexTranslatedName").Value = LANG_STRING("frmDeviceEditor", "TAB_C_VAR", Nothing)
+                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("DimensionIndexTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_C_VAR", Nothing)
                                         Case 1
-                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("DimensionIndexTranslatedName").Value = LANG_STRING("frmDeviceEditor", "TAB_C_BP1", Nothing)
+                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("DimensionIndexTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_C_BP1", Nothing)
                                         Case 2
-                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("DimensionIndexTranslatedName").Value = LANG_STRING("frmDeviceEditor", "TAB_C_BP2", Nothing)
+                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("DimensionIndexTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_C_BP2", Nothing)
                                         Case 3
-                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("DimensionIndexTranslatedName").Value = LANG_STRING("frmDeviceEditor", "TAB_C_BP3", Nothing)
+                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("DimensionIndexTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_C_BP3", Nothing)
                                         Case Else
                                             FormulaRelatedObjectsList.Rows(i_inList).Cells("DimensionIndexTranslatedName").Value = ""
                                     End Select
@@ -361,7 +361,7 @@ Public Class FormulasControl
     ''' refreshed afterwards.
     ''' </summary>
     Sub CambiaRecordSecco()
-        If Not Main_Form.Enabled Then Exit Sub
+        If Not frmDeviceEditor.Enabled Then Exit Sub
         ' Tab order is switched on for the copy, and its previous state is restored after it.
         Dim ABIL_OLD As Boolean = TabOrderAbilitato(True)
         If CaricamentoInCorso Then
@@ -388,7 +388,7 @@ Public Class FormulasControl
     ''' index 1), and pass 3 finds nothing and ends the loop.
     ''' </summary>
     Private Sub Formulas_Navigator_EliminaInutilizzati_Click(sender As Object, e As EventArgs) Handles Formulas_Navigator_EliminaInutilizzati.Click
-        Main_Form.Enabled = False
+        frmDeviceEditor.Enabled = False
         Me.Cursor = Cursors.WaitCursor
         Dim trovato As Boolean
         Do
@@ -418,7 +418,7 @@ Public Class FormulasControl
         Me.Cursor = Cursors.Default
         ' Main_Form must be enabled again before CambiaRecordSecco, which returns without doing
         ' anything while Main_Form is disabled.
-        Main_Form.Enabled = True
+        frmDeviceEditor.Enabled = True
         SetTabellaDirty()
         CambiaRecordSecco()
     End Sub
@@ -542,7 +542,7 @@ Public Class FormulasControl
             If FormulaRelatedObjectsList.CurrentCell.RowIndex >= 0 Then
                 Select Case CStr(FormulaRelatedObjectsList.CurrentRow.Cells.Item("TableName").Value)
                     Case "Channels"
-                        Main_Form.MainTabs.SelectedTab = Main_Form.MainTabs.TabPages("TabPageChannels")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageChannels")
                         For i As Integer = 0 To g_Channels.ChannelsNavigator.BindingSource.Count - 1
                             Dim row As DataRow = CType(g_Channels.ChannelsNavigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("TabAdr")) = offset_add Then
@@ -551,8 +551,8 @@ Public Class FormulasControl
                             End If
                         Next
                     Case "CalibrationValues"
-                        Main_Form.MainTabs.SelectedTab = Main_Form.MainTabs.TabPages("TabPageCalibrations")
-                        Main_Form.TabCalibrationsObjects.SelectedTab = Main_Form.TabCalibrationsObjects.TabPages("TabPageCalibrationValues")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
+                        frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationValues")
                         For i As Integer = 0 To g_Values.Values_Navigator.BindingSource.Count - 1
                             Dim row As DataRow = CType(g_Values.Values_Navigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("OffsetByte")) = offset_add Then
@@ -561,8 +561,8 @@ Public Class FormulasControl
                             End If
                         Next
                     Case "CalibrationCurves"
-                        Main_Form.MainTabs.SelectedTab = Main_Form.MainTabs.TabPages("TabPageCalibrations")
-                        Main_Form.TabCalibrationsObjects.SelectedTab = Main_Form.TabCalibrationsObjects.TabPages("TabPageCalibrationCurves")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
+                        frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCurves")
                         For i As Integer = 0 To g_Curves.MyNavigator.BindingSource.Count - 1
                             Dim row As DataRow = CType(g_Curves.MyNavigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("OffsetByte")) = offset_add Then
@@ -572,8 +572,8 @@ Public Class FormulasControl
                             End If
                         Next
                     Case "CalibrationMaps"
-                        Main_Form.MainTabs.SelectedTab = Main_Form.MainTabs.TabPages("TabPageCalibrations")
-                        Main_Form.TabCalibrationsObjects.SelectedTab = Main_Form.TabCalibrationsObjects.TabPages("TabPageCalibrationMaps")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
+                        frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationMaps")
                         For i As Integer = 0 To g_Maps.MyNavigator.BindingSource.Count - 1
                             Dim row As DataRow = CType(g_Maps.MyNavigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("OffsetByte")) = offset_add Then
@@ -583,8 +583,8 @@ Public Class FormulasControl
                             End If
                         Next
                     Case "CalibrationCuboids"
-                        Main_Form.MainTabs.SelectedTab = Main_Form.MainTabs.TabPages("TabPageCalibrations")
-                        Main_Form.TabCalibrationsObjects.SelectedTab = Main_Form.TabCalibrationsObjects.TabPages("TabPageCalibrationCuboids")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
+                        frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCuboids")
                         For i As Integer = 0 To g_Cuboids.MyNavigator.BindingSource.Count - 1
                             Dim row As DataRow = CType(g_Cuboids.MyNavigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("OffsetByte")) = offset_add Then
@@ -594,12 +594,12 @@ Public Class FormulasControl
                             End If
                         Next
                     Case "CalibrationSharedAxes"
-                        Main_Form.MainTabs.SelectedTab = Main_Form.MainTabs.TabPages("TabPageCalibrations")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
 
                         ' The shared-axes page may be absent; in that case the main tab has
                         ' already changed and nothing else happens.
-                        If Main_Form.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes") Is Nothing Then Exit Sub
-                        Main_Form.TabCalibrationsObjects.SelectedTab = Main_Form.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes")
+                        If frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes") Is Nothing Then Exit Sub
+                        frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes")
                         For i As Integer = 0 To g_SharedAxes.MyNavigator.BindingSource.Count - 1
                             Dim row As DataRow = CType(g_SharedAxes.MyNavigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("OffsetByte")) = offset_add Then
@@ -634,13 +634,13 @@ Public Class FormulasControl
         InitTXT23(Me)
         Carico_lingua_form(FILE_LINGUA, LINGUA_CORRENTE, Me, "frmDeviceEditor", True)
 
-        Formula_Help.Text = LANG_STRING("ToolTip", "CALIBRATIONBASEDSCALING", New String() {})
+        Formula_Help.Text = GetLangItem("ToolTip", "CALIBRATIONBASEDSCALING", New String() {})
         ' Add any initialization after the InitializeComponent() call.
         Formulas_Navigator.Visible = True
 
-        Formulas_Navigator_Aggiungi.Text = LANG_STRING(Main_Form.Name, "BUTTON_COMMON_ADD", Nothing)
-        Formulas_Navigator_Elimina.Text = LANG_STRING(Main_Form.Name, "BUTTON_COMMON_DELETE", Nothing)
-        Formulas_Navigator_EliminaInutilizzati.Text = LANG_STRING(Main_Form.Name, "BUTTON_COMMON_DELETE_UNUSED", Nothing)
+        Formulas_Navigator_Aggiungi.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_ADD", Nothing)
+        Formulas_Navigator_Elimina.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE", Nothing)
+        Formulas_Navigator_EliminaInutilizzati.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE_UNUSED", Nothing)
 
         SetToolStripNavigation(Formulas_Navigator)
         ' Until a BindingSource is attached, this leaves delete, rename and editing disabled.

@@ -71,12 +71,12 @@ Public Class FrmSpecialFunctions
         ' the title bar and borders.
         Me.Height = h + 70
 
-        If Tabs.Tables.Contains("TabDatalogger") Then
+        If DeviceDataSet.Tables.Contains("TabDatalogger") Then
             DataloggerPictureBox.Image = My.Resources.qon
         Else
             DataloggerPictureBox.Image = My.Resources.qoff
         End If
-        If Tabs.Tables.Contains("TabOscilloscope") Then
+        If DeviceDataSet.Tables.Contains("TabOscilloscope") Then
             OscilloscopePictureBox.Image = My.Resources.qon
         Else
             OscilloscopePictureBox.Image = My.Resources.qoff
@@ -88,19 +88,19 @@ Public Class FrmSpecialFunctions
             ArrayGroupPictureBox.Image = My.Resources.qoff
         End If
 
-        If Tabs.Tables.Contains("TabDiagOUT") Then
+        If DeviceDataSet.Tables.Contains("TabDiagOUT") Then
             DisgnosiUscitePictureBox.Image = My.Resources.qon
         Else
             DisgnosiUscitePictureBox.Image = My.Resources.qoff
         End If
 
-        If Tabs.Tables.Contains("TabEngineOnOff") Then
+        If DeviceDataSet.Tables.Contains("TabEngineOnOff") Then
             EngineOnOffPictureBox.Image = My.Resources.qon
         Else
             EngineOnOffPictureBox.Image = My.Resources.qoff
         End If
 
-        If Tabs.Tables.Contains("Reset") Then
+        If DeviceDataSet.Tables.Contains("Reset") Then
             ResetPictureBox.Image = My.Resources.qon
         Else
             ResetPictureBox.Image = My.Resources.qoff
@@ -111,14 +111,14 @@ Public Class FrmSpecialFunctions
         ' column. Otherwise it shows off, including when the table is missing.
         AutomaticDescriptorSelectorPictureBox.Image = My.Resources.qoff
 
-        If Tabs.Tables.Contains("CalibrationTypes") Then
-            If Tabs.Tables("CalibrationTypes").Columns.Contains("SelectorVariableOffset") Then
+        If DeviceDataSet.Tables.Contains("CalibrationTypes") Then
+            If DeviceDataSet.Tables("CalibrationTypes").Columns.Contains("SelectorVariableOffset") Then
                 AutomaticDescriptorSelectorPictureBox.Image = My.Resources.qon
             End If
 
         End If
 
-        If Tabs.Tables.Contains("CAN_Id_List") Then
+        If DeviceDataSet.Tables.Contains("CAN_Id_List") Then
             MultiDevicePictureBox.Image = My.Resources.qon
         Else
             MultiDevicePictureBox.Image = My.Resources.qoff
@@ -135,10 +135,10 @@ Public Class FrmSpecialFunctions
         Dim RET As Boolean = False
 
 
-        If Tabs.Tables.Contains("ELFData") Then
-            If Tabs.Tables("ELFData").Columns.Contains("ArrayGroupingFlag") Then
-                If Tabs.Tables("ELFData").Rows.Count = 1 Then
-                    RET = Tabs.Tables("ELFData").Rows(0)("ArrayGroupingFlag")
+        If DeviceDataSet.Tables.Contains("ELFData") Then
+            If DeviceDataSet.Tables("ELFData").Columns.Contains("ArrayGroupingFlag") Then
+                If DeviceDataSet.Tables("ELFData").Rows.Count = 1 Then
+                    RET = DeviceDataSet.Tables("ELFData").Rows(0)("ArrayGroupingFlag")
                 End If
             End If
         End If
@@ -146,13 +146,13 @@ Public Class FrmSpecialFunctions
         Return RET
     End Function
     Private Sub DataloggerPictureBox_Click(sender As Object, e As EventArgs) Handles DataloggerPictureBox.Click
-        If Tabs.Tables.Contains("TabDatalogger") Then
+        If DeviceDataSet.Tables.Contains("TabDatalogger") Then
             ' Removing asks for confirmation first. Answering No leaves the table and the flags
             ' untouched.
             Dim result As MsgBoxResult = BRISATIX_MsgBox(sFunzione, sSottoFunzione, Id_form_corrente, MsgBoxStyle.YesNo, 68, LabelDatalogger.Text)
 
             If result = MsgBoxResult.Yes Then
-                Tabs.Tables.Remove("TabDatalogger")
+                DeviceDataSet.Tables.Remove("TabDatalogger")
                 Segna_Come_Modificato(True)
                 ModificheSuFileOPF = True
                 Modifiche_string_OPF += vbCrLf & "TabDatalogger" & " was removed"
@@ -253,9 +253,9 @@ Public Class FrmSpecialFunctions
             Dim new_dt As New DataTable
             new_dt = ds_new.Tables(nometabella).Copy
 
-            Tabs.Tables.Add(new_dt)
+            DeviceDataSet.Tables.Add(new_dt)
 
-            CopyTables(ds_new.Tables(nometabella), Tabs.Tables(nometabella), "")
+            CopyTables(ds_new.Tables(nometabella), DeviceDataSet.Tables(nometabella), "")
 
             Segna_Come_Modificato(True)
             ModificheSuFileOPF = True
@@ -272,17 +272,17 @@ Public Class FrmSpecialFunctions
 
             ' Without ELFData the click changes nothing. When ELFData is present, the code assumes
             ' it has at least one row.
-            If Tabs.Tables.Contains("ELFData") Then
+            If DeviceDataSet.Tables.Contains("ELFData") Then
 
-                If Not Tabs.Tables("ELFData").Columns.Contains("ArrayGroupingFlag") Then
-                    Tabs.Tables("ELFData").Columns.Add(AggiungiCampo("ArrayGroupingFlag", 1, Nothing))
+                If Not DeviceDataSet.Tables("ELFData").Columns.Contains("ArrayGroupingFlag") Then
+                    DeviceDataSet.Tables("ELFData").Columns.Add(AggiungiCampo("ArrayGroupingFlag", 1, Nothing))
 
                 End If
-                Tabs.Tables("ELFData").Rows(0)("ArrayGroupingFlag") = True
+                DeviceDataSet.Tables("ELFData").Rows(0)("ArrayGroupingFlag") = True
                 Segna_Come_Modificato(True)
             End If
         Else
-            Tabs.Tables("ELFData").Rows(0)("ArrayGroupingFlag") = False
+            DeviceDataSet.Tables("ELFData").Rows(0)("ArrayGroupingFlag") = False
             Segna_Come_Modificato(True)
         End If
         ' The image is read back from the data rather than assumed. With more than one ELFData row
@@ -306,23 +306,23 @@ Public Class FrmSpecialFunctions
 
 
     Private Sub AutomaticDescriptorSelectorPictureBox_Click(sender As Object, e As EventArgs) Handles AutomaticDescriptorSelectorPictureBox.Click
-        If Tabs.Tables.Contains("CalibrationTypes") Then
-            If Tabs.Tables("CalibrationTypes").Columns.Contains("SelectorVariableOffset") Then
+        If DeviceDataSet.Tables.Contains("CalibrationTypes") Then
+            If DeviceDataSet.Tables("CalibrationTypes").Columns.Contains("SelectorVariableOffset") Then
                 ' Each column is removed in its own Try, so a missing Size or Value column does
                 ' not stop the others from being removed.
                 Try
-                    Tabs.Tables("CalibrationTypes").Columns.Remove("SelectorVariableOffset")
+                    DeviceDataSet.Tables("CalibrationTypes").Columns.Remove("SelectorVariableOffset")
                 Catch ex As Exception
 
                 End Try
 
                 Try
-                    Tabs.Tables("CalibrationTypes").Columns.Remove("SelectorVariableSize")
+                    DeviceDataSet.Tables("CalibrationTypes").Columns.Remove("SelectorVariableSize")
                 Catch ex As Exception
 
                 End Try
                 Try
-                    Tabs.Tables("CalibrationTypes").Columns.Remove("SelectorVariableValue")
+                    DeviceDataSet.Tables("CalibrationTypes").Columns.Remove("SelectorVariableValue")
                 Catch ex As Exception
 
                 End Try
@@ -333,9 +333,9 @@ Public Class FrmSpecialFunctions
             Else
                 ' SelectorVariableOffset is the column the on/off state is judged by. The other
                 ' two are added and removed alongside it.
-                Tabs.Tables("CalibrationTypes").Columns.Add(AggiungiCampo("SelectorVariableOffset", 10, ""))
-                Tabs.Tables("CalibrationTypes").Columns.Add(AggiungiCampo("SelectorVariableSize", 4, 0))
-                Tabs.Tables("CalibrationTypes").Columns.Add(AggiungiCampo("SelectorVariableValue", 4, 0))
+                DeviceDataSet.Tables("CalibrationTypes").Columns.Add(AggiungiCampo("SelectorVariableOffset", 10, ""))
+                DeviceDataSet.Tables("CalibrationTypes").Columns.Add(AggiungiCampo("SelectorVariableSize", 4, 0))
+                DeviceDataSet.Tables("CalibrationTypes").Columns.Add(AggiungiCampo("SelectorVariableValue", 4, 0))
                 Segna_Come_Modificato(True)
                 AutomaticDescriptorSelectorPictureBox.Image = My.Resources.qon
 
@@ -367,11 +367,11 @@ Public Class FrmSpecialFunctions
 
     End Sub
     Private Sub OscilloscopePictureBox_Click(sender As Object, e As EventArgs) Handles OscilloscopePictureBox.Click
-        If Tabs.Tables.Contains("TabOscilloscope") Then
+        If DeviceDataSet.Tables.Contains("TabOscilloscope") Then
             Dim result As MsgBoxResult = BRISATIX_MsgBox(sFunzione, sSottoFunzione, Id_form_corrente, MsgBoxStyle.YesNo, 68, LabelOscilloscope.Text)
 
             If result = MsgBoxResult.Yes Then
-                Tabs.Tables.Remove("TabOscilloscope")
+                DeviceDataSet.Tables.Remove("TabOscilloscope")
                 Segna_Come_Modificato(True)
                 ModificheSuFileOPF = True
                 Modifiche_string_OPF += vbCrLf & "TabOscilloscope" & " was removed"
@@ -438,9 +438,9 @@ Public Class FrmSpecialFunctions
     End Sub
 
     Private Sub MultiDevicePictureBox_Click(sender As Object, e As EventArgs) Handles MultiDevicePictureBox.Click
-        If Tabs.Tables.Contains("CAN_Id_List") Then
+        If DeviceDataSet.Tables.Contains("CAN_Id_List") Then
             ' Unlike the datalogger and oscilloscope, this removal asks for no confirmation.
-            Tabs.Tables.Remove("CAN_Id_List")
+            DeviceDataSet.Tables.Remove("CAN_Id_List")
             Segna_Come_Modificato(True)
             ModificheSuFileOPF = True
             Modifiche_string_OPF += vbCrLf & "CAN_Id_List" & " was removed"
@@ -449,7 +449,7 @@ Public Class FrmSpecialFunctions
         End If
         ' CAN_Id must exist, or Copy is called on Nothing. The copy carries its data, so clearing
         ' it does not touch CAN_Id.
-        Dim t As DataTable = Tabs.Tables("CAN_Id").Copy
+        Dim t As DataTable = DeviceDataSet.Tables("CAN_Id").Copy
         t.TableName = "CAN_Id_List"
 
         If t.Rows.Count > 0 Then
@@ -467,7 +467,7 @@ Public Class FrmSpecialFunctions
             t.Columns.Remove("Kernel_Extended_CAN_Id_Flag")
         End If
 
-        Tabs.Tables.Add(t)
+        DeviceDataSet.Tables.Add(t)
         Segna_Come_Modificato(True)
         MultiDevicePictureBox.Image = My.Resources.qon
     End Sub

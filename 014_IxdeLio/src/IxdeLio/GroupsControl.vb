@@ -33,9 +33,9 @@ Public Class GroupsControl
 
         GroupsNavigator.Visible = True
         ' These are assigned after Carico_lingua_form, so these texts are the ones shown.
-        Groups_Navigator_Aggiungi.Text = GetRunTimeCommonLabel(FormPrincipale.Name, "BUTTON_COMMON_ADD", Nothing)
-        Groups_Navigator_Elimina.Text = GetRunTimeCommonLabel(FormPrincipale.Name, "BUTTON_COMMON_DELETE", Nothing)
-        Groups_Navigator_EliminaInutilizzati.Text = GetRunTimeCommonLabel(FormPrincipale.Name, "BUTTON_COMMON_DELETE_UNUSED", Nothing)
+        Groups_Navigator_Aggiungi.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_ADD", Nothing)
+        Groups_Navigator_Elimina.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE", Nothing)
+        Groups_Navigator_EliminaInutilizzati.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE_UNUSED", Nothing)
 
         CentraBarraNavigazione(GroupsNavigator)
     End Sub
@@ -66,7 +66,7 @@ Public Class GroupsControl
         Dim IDToDelete As String
 
         ' Without a Groups table, the method returns before the grid settings are reloaded.
-        If DBDataSet.Tables.Contains(TabellaIdx) = False Then Exit Sub
+        If DeviceDataSet.Tables.Contains(TabellaIdx) = False Then Exit Sub
         If GroupsNavigator.BindingSource.List.Count > 0 Then
             Ricordo = CType(GroupsNavigator.BindingSource.Current, System.Data.DataRowView).Row
             IDToDelete = Ricordo("ID")
@@ -120,21 +120,21 @@ Public Class GroupsControl
         ' Columns are rebuilt on each call. The hidden TableName column is what AttivaOggetto and
         ' the move handlers read.
         GroupRelatedObjectsList.Columns.Clear()
-        GroupRelatedObjectsList.Columns.Add("FactoryName", GetRunTimeCommonLabel("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing))
+        GroupRelatedObjectsList.Columns.Add("FactoryName", GetLangItem("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing))
         GroupRelatedObjectsList.Columns.Add("TableName", "")
         GroupRelatedObjectsList.Columns("TableName").Visible = False
-        GroupRelatedObjectsList.Columns.Add("TableTranslatedName", GetRunTimeCommonLabel("frmDeviceEditor", "LABEL_X_CONTAINERNAME", Nothing))
-        GroupRelatedObjectsList.Columns.Add("Descriptor", GetRunTimeCommonLabel("frmDeviceEditor", "LABEL_X_DESCRIPTORNAME", Nothing))
-        GroupRelatedObjectsList.Columns.Add("Offset", GetRunTimeCommonLabel("frmDeviceEditor", "LABEL_X_RELATIVEADDRESS", Nothing))
+        GroupRelatedObjectsList.Columns.Add("TableTranslatedName", GetLangItem("frmDeviceEditor", "LABEL_X_CONTAINERNAME", Nothing))
+        GroupRelatedObjectsList.Columns.Add("Descriptor", GetLangItem("frmDeviceEditor", "LABEL_X_DESCRIPTORNAME", Nothing))
+        GroupRelatedObjectsList.Columns.Add("Offset", GetLangItem("frmDeviceEditor", "LABEL_X_RELATIVEADDRESS", Nothing))
 
         Dim txt1, txt2, txt4, txt5, txt6, txt7 As String
 
-        txt1 = GetRunTimeCommonLabel("frmDeviceEditor", "TAB_CHANNELS", Nothing)
-        txt2 = GetRunTimeCommonLabel("frmDeviceEditor", "TAB_VALUES", Nothing)
-        txt4 = GetRunTimeCommonLabel("frmDeviceEditor", "TAB_SHAREDAXES", Nothing)
-        txt5 = GetRunTimeCommonLabel("frmDeviceEditor", "TAB_CURVES", Nothing)
-        txt6 = GetRunTimeCommonLabel("frmDeviceEditor", "TAB_MAPS", Nothing)
-        txt7 = GetRunTimeCommonLabel("frmDeviceEditor", "TAB_CUBOIDS", Nothing)
+        txt1 = GetLangItem("frmDeviceEditor", "TAB_CHANNELS", Nothing)
+        txt2 = GetLangItem("frmDeviceEditor", "TAB_VALUES", Nothing)
+        txt4 = GetLangItem("frmDeviceEditor", "TAB_SHAREDAXES", Nothing)
+        txt5 = GetLangItem("frmDeviceEditor", "TAB_CURVES", Nothing)
+        txt6 = GetLangItem("frmDeviceEditor", "TAB_MAPS", Nothing)
+        txt7 = GetLangItem("frmDeviceEditor", "TAB_CUBOIDS", Nothing)
 
         If DeviceEditorReadyToWork = True Then
 
@@ -211,7 +211,7 @@ Public Class GroupsControl
             GroupRelatedObjectsList.Rows.Clear()
         End If
         ' Delete is enabled, on the first instance, only while Groups has rows not marked deleted.
-        If GetFirstInstance() IsNot Nothing Then GetFirstInstance().Groups_Navigator_Elimina.Enabled = (DBDataSet.Tables("Groups").Select.Length > 0)
+        If GetFirstInstance() IsNot Nothing Then GetFirstInstance().Groups_Navigator_Elimina.Enabled = (DeviceDataSet.Tables("Groups").Select.Length > 0)
 
         GroupRelatedObjectsList.Columns("FactoryName").AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
         GroupRelatedObjectsList.Columns("TableTranslatedName").Width = 70
@@ -255,12 +255,12 @@ Public Class GroupsControl
         GroupFreeObjectsList.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
         Dim txt1, txt2, txt4, txt5, txt6, txt7 As String
 
-        txt1 = GetRunTimeCommonLabel("frmDeviceEditor", "TAB_CHANNELS", Nothing)
-        txt2 = GetRunTimeCommonLabel("frmDeviceEditor", "TAB_VALUES", Nothing)
-        txt4 = GetRunTimeCommonLabel("frmDeviceEditor", "TAB_SHAREDAXES", Nothing)
-        txt5 = GetRunTimeCommonLabel("frmDeviceEditor", "TAB_CURVES", Nothing)
-        txt6 = GetRunTimeCommonLabel("frmDeviceEditor", "TAB_MAPS", Nothing)
-        txt7 = GetRunTimeCommonLabel("frmDeviceEditor", "TAB_CUBOIDS", Nothing)
+        txt1 = GetLangItem("frmDeviceEditor", "TAB_CHANNELS", Nothing)
+        txt2 = GetLangItem("frmDeviceEditor", "TAB_VALUES", Nothing)
+        txt4 = GetLangItem("frmDeviceEditor", "TAB_SHAREDAXES", Nothing)
+        txt5 = GetLangItem("frmDeviceEditor", "TAB_CURVES", Nothing)
+        txt6 = GetLangItem("frmDeviceEditor", "TAB_MAPS", Nothing)
+        txt7 = GetLangItem("frmDeviceEditor", "TAB_CUBOIDS", Nothing)
 
         ' All columns are strings, so offsets are stored as text. Readers convert them back with
         ' CInt or CType.
@@ -322,15 +322,15 @@ Public Class GroupsControl
         ' The table is bound even when the editor is not ready, so the five columns always exist
         ' for the header setup below.
         GroupFreeObjectsList.DataSource = tabelladati
-        GroupFreeObjectsList.Columns("FactoryName").HeaderText = GetRunTimeCommonLabel("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing)
+        GroupFreeObjectsList.Columns("FactoryName").HeaderText = GetLangItem("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing)
         GroupFreeObjectsList.Columns("FactoryName").AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
         GroupFreeObjectsList.Columns("TableName").HeaderText = ""
         GroupFreeObjectsList.Columns("TableName").Visible = False
-        GroupFreeObjectsList.Columns("TableTranslatedName").HeaderText = GetRunTimeCommonLabel("frmDeviceEditor", "LABEL_X_CONTAINERNAME", Nothing)
+        GroupFreeObjectsList.Columns("TableTranslatedName").HeaderText = GetLangItem("frmDeviceEditor", "LABEL_X_CONTAINERNAME", Nothing)
         GroupFreeObjectsList.Columns("TableTranslatedName").Width = 70
-        GroupFreeObjectsList.Columns("Descriptor").HeaderText = GetRunTimeCommonLabel("frmDeviceEditor", "LABEL_X_DESCRIPTORNAME", Nothing)
+        GroupFreeObjectsList.Columns("Descriptor").HeaderText = GetLangItem("frmDeviceEditor", "LABEL_X_DESCRIPTORNAME", Nothing)
         GroupFreeObjectsList.Columns("Descriptor").AutoSizeMode = DataGridViewAutoSizeColumnMode.DisplayedCells
-        GroupFreeObjectsList.Columns("Offset").HeaderText = GetRunTimeCommonLabel("frmDeviceEditor", "LABEL_X_RELATIVEADDRESS", Nothing)
+        GroupFreeObjectsList.Columns("Offset").HeaderText = GetLangItem("frmDeviceEditor", "LABEL_X_RELATIVEADDRESS", Nothing)
         GroupFreeObjectsList.Columns("Offset").Width = 60
 
         ' This runs right after binding, when grid row n is still item n of Lista_Successivo. Gray
@@ -433,7 +433,7 @@ Public Class GroupsControl
         curs = Windows.Forms.Cursor.Current
         Windows.Forms.Cursor.Current = Cursors.WaitCursor
 
-        For Each oldtable In DBDataSet.Tables
+        For Each oldtable In DeviceDataSet.Tables
             ' mi riguardo tutte le tabelle che hanno il gruppone e le cambio.
             If oldtable.TableName <> "Groups" Then
 
@@ -451,7 +451,7 @@ Public Class GroupsControl
 
         Call gestioneeditdadatagrid(GROUP_DATAGRID)
         ' The Groups row is found by its old ID and renamed after all references.
-        Dim Ricordi() As DataRow = DBDataSet.Tables("Groups").Select("ID='" & vecchioID & "'")
+        Dim Ricordi() As DataRow = DeviceDataSet.Tables("Groups").Select("ID='" & vecchioID & "'")
         If Ricordi.Length > 0 Then
             Ricordi(0).BeginEdit()
             Ricordi(0).Item("ID") = nuovoGruppone
@@ -488,14 +488,14 @@ Public Class GroupsControl
             Exit Sub
         End If
         Dim insRic As DataRow
-        insRic = DBDataSet.Tables("Groups").NewRow
+        insRic = DeviceDataSet.Tables("Groups").NewRow
         insRic("ID") = risposta
         ' Both language names start as the ID, and Visible starts True.
         insRic("VarNameL0") = risposta
         insRic("VarNameL1") = risposta
         insRic("Visible") = True
 
-        DBDataSet.Tables("Groups").Rows.Add(insRic)
+        DeviceDataSet.Tables("Groups").Rows.Add(insRic)
 
         Call SegnalaModificaDati(True)
         Call AggiornaVisualizzazioneDati()
@@ -504,7 +504,7 @@ Public Class GroupsControl
     End Sub
 
     Private Sub GroupsControl_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        cerca.ToolTipText = GetRunTimeCommonLabel("frmDeviceEditor", "TXT35", Nothing)
+        cerca.ToolTipText = GetLangItem("frmDeviceEditor", "TXT35", Nothing)
 
         Dim c As DataGridViewColumn
         ' Column clicks do not sort the view. A header click instead reorders the Groups table
@@ -526,7 +526,7 @@ Public Class GroupsControl
         testo = "VarNameL"
 
         ' The colon is stripped from the label before it is used as a header.
-        testo2 = GetRunTimeCommonLabel("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing).Replace(":", "")
+        testo2 = GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing).Replace(":", "")
 
 
         ' Language columns are named VarNameL plus the language index. Trim removes the leading
@@ -613,7 +613,7 @@ Public Class GroupsControl
 
         Call gestioneeditdadatagrid(GROUP_DATAGRID)
 
-        Dim Ricordi() As DataRow = DBDataSet.Tables("Groups").Select("ID='" & vecchioID & "'")
+        Dim Ricordi() As DataRow = DeviceDataSet.Tables("Groups").Select("ID='" & vecchioID & "'")
         If Ricordi.Length > 0 Then
             Ricordi(0).BeginEdit()
             Ricordi(0).Item("Visible") = nuovovalore
@@ -664,15 +664,15 @@ Public Class GroupsControl
         ' rows.
         Do
             ph = False
-            Dim Ricordi() As DataRow = DBDataSet.Tables("Groups").Select
+            Dim Ricordi() As DataRow = DeviceDataSet.Tables("Groups").Select
             For Each ricordo As DataRow In Ricordi
                 Dim GroupID As String = ricordo("ID")
-                If Not (GruppoUtilizzato(DBDataSet, GroupID)) Then
+                If Not (GruppoUtilizzato(DeviceDataSet, GroupID)) Then
                     ricordo.Delete()
                     ' AcceptChanges commits every pending change in DBDataSet, not only this
                     ' deletion, and detaches the deleted row. The change is flagged through
                     ' SegnalaModificaDati and NeedToBeSavedDBSet instead.
-                    DBDataSet.AcceptChanges()   ' Chiude l'operazione di patch da Default a VO
+                    DeviceDataSet.AcceptChanges()   ' Chiude l'operazione di patch da Default a VO
                     Call SegnalaModificaDati(True)
                     NeedToBeSavedDBSet = True
                     LOGGING_STRING += vbCrLf + "Groups Delete " + GroupID
@@ -721,7 +721,7 @@ Public Class GroupsControl
             If Lista.CurrentCell.RowIndex >= 0 Then
                 Select Case CStr(Lista.CurrentRow.Cells("TableName").Value)
                     Case "Channels"
-                        FormPrincipale.MainTabs.SelectedTab = FormPrincipale.MainTabs.TabPages("TabPageChannels")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageChannels")
                         ' The first row whose TabAdr equals the offset becomes current. With no
                         ' match, the tab is still switched and the position is kept.
                         For riga As Integer = 0 To GetFirstChannelsInstance.ChannelsNavigator.BindingSource.Count - 1
@@ -732,8 +732,8 @@ Public Class GroupsControl
                             End If
                         Next
                     Case "CalibrationValues"
-                        FormPrincipale.MainTabs.SelectedTab = FormPrincipale.MainTabs.TabPages("TabPageCalibrations")
-                        FormPrincipale.TabCalibrationsObjects.SelectedTab = FormPrincipale.TabCalibrationsObjects.TabPages("TabPageCalibrationValues")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
+                        frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationValues")
                         For riga As Integer = 0 To GetFirstValuesInstance.Values_Navigator.BindingSource.Count - 1
                             Dim ricordo As DataRow = CType(GetFirstValuesInstance.Values_Navigator.BindingSource.List(riga), System.Data.DataRowView).Row
                             If CInt(ricordo("OffsetByte")) = offset Then
@@ -742,8 +742,8 @@ Public Class GroupsControl
                             End If
                         Next
                     Case "CalibrationCurves"
-                        FormPrincipale.MainTabs.SelectedTab = FormPrincipale.MainTabs.TabPages("TabPageCalibrations")
-                        FormPrincipale.TabCalibrationsObjects.SelectedTab = FormPrincipale.TabCalibrationsObjects.TabPages("TabPageCalibrationCurves")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
+                        frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCurves")
 
                         For riga As Integer = 0 To GetFirstCurvesInstance.MyNavigator.BindingSource.Count - 1
                             Dim ricordo As DataRow = CType(GetFirstCurvesInstance.MyNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
@@ -753,8 +753,8 @@ Public Class GroupsControl
                             End If
                         Next
                     Case "CalibrationMaps"
-                        FormPrincipale.MainTabs.SelectedTab = FormPrincipale.MainTabs.TabPages("TabPageCalibrations")
-                        FormPrincipale.TabCalibrationsObjects.SelectedTab = FormPrincipale.TabCalibrationsObjects.TabPages("TabPageCalibrationMaps")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
+                        frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationMaps")
                         For riga As Integer = 0 To GetFirstMapsInstance.MyNavigator.BindingSource.Count - 1
                             Dim ricordo As DataRow = CType(GetFirstMapsInstance.MyNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
                             If CInt(ricordo("OffsetByte")) = offset Then
@@ -763,8 +763,8 @@ Public Class GroupsControl
                             End If
                         Next
                     Case "CalibrationCuboids"
-                        FormPrincipale.MainTabs.SelectedTab = FormPrincipale.MainTabs.TabPages("TabPageCalibrations")
-                        FormPrincipale.TabCalibrationsObjects.SelectedTab = FormPrincipale.TabCalibrationsObjects.TabPages("TabPageCalibrationCuboids")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
+                        frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCuboids")
                         For riga As Integer = 0 To GetFirstCuboidsInstance.MyNavigator.BindingSource.Count - 1
                             Dim ricordo As DataRow = CType(GetFirstCuboidsInstance.MyNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
                             If CInt(ricordo("OffsetByte")) = offset Then
@@ -774,11 +774,11 @@ Public Class GroupsControl
                         Next
 
                     Case "CalibrationSharedAxes"
-                        FormPrincipale.MainTabs.SelectedTab = FormPrincipale.MainTabs.TabPages("TabPageCalibrations")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         ' The shared-axes page may be absent. In that case only the Calibrations
                         ' tab is selected.
-                        If FormPrincipale.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes") IsNot Nothing Then
-                            FormPrincipale.TabCalibrationsObjects.SelectedTab = FormPrincipale.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes")
+                        If frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes") IsNot Nothing Then
+                            frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes")
                             For riga As Integer = 0 To GetFirstSharedAxesInstance.MyNavigator.BindingSource.Count - 1
                                 Dim ricordo As DataRow = CType(GetFirstSharedAxesInstance.MyNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
                                 If CInt(ricordo("OffsetByte")) = offset Then
@@ -821,7 +821,7 @@ Public Class GroupsControl
                     If GroupsNavigator.BindingSource IsNot Nothing Then
                         If GroupRelatedObjectsList.SelectedCells.Count > 0 Then
                             ContextMenuStrip1.Items.Clear()
-                            Dim c2 As ToolStripMenuItem = New ToolStripMenuItem(GetRunTimeCommonLabel("frmDeviceEditor", "MENU_MOVEITEMTOGROUP", Nothing))
+                            Dim c2 As ToolStripMenuItem = New ToolStripMenuItem(GetLangItem("frmDeviceEditor", "MENU_MOVEITEMTOGROUP", Nothing))
                             ContextMenuStrip1.Items.Add(c2)
 
                             Dim Ricordo As DataRow = CType(GroupsNavigator.BindingSource.Current, System.Data.DataRowView).Row
@@ -875,7 +875,7 @@ Public Class GroupsControl
                     ' Channels are matched on TabAdr alone across the whole table. Calibration
                     ' objects are matched on CalibrationTypeID equal to the descriptor, then on
                     ' OffsetByte. Only the first match is changed.
-                    Dim elenco_ricordi() As Data.DataRow = DBDataSet.Tables("Channels").Select
+                    Dim elenco_ricordi() As Data.DataRow = DeviceDataSet.Tables("Channels").Select
                     Dim t As Integer = 0
 Tabella_ricerca_ricordo:
                     If t < elenco_ricordi.Length Then
@@ -888,7 +888,7 @@ Tabella_ricerca_ricordo:
                         End If
                     End If
                 Case "CalibrationValues"
-                    Dim elenco_ricordi() As Data.DataRow = DBDataSet.Tables("CalibrationValues").Select("CalibrationTypeID='" & descrittore & "'")
+                    Dim elenco_ricordi() As Data.DataRow = DeviceDataSet.Tables("CalibrationValues").Select("CalibrationTypeID='" & descrittore & "'")
                     Dim t As Integer = 0
 Tabella_ricerca_ricordo2:
                     If t < elenco_ricordi.Length Then
@@ -902,7 +902,7 @@ Tabella_ricerca_ricordo2:
                     End If
 
                 Case "CalibrationCurves"
-                    Dim elenco_ricordi() As Data.DataRow = DBDataSet.Tables("CalibrationCurves").Select("CalibrationTypeID='" & descrittore & "'")
+                    Dim elenco_ricordi() As Data.DataRow = DeviceDataSet.Tables("CalibrationCurves").Select("CalibrationTypeID='" & descrittore & "'")
                     Dim t As Integer = 0
 Tabella_ricerca_ricordo3:
                     If t < elenco_ricordi.Length Then
@@ -915,7 +915,7 @@ Tabella_ricerca_ricordo3:
                         End If
                     End If
                 Case "CalibrationMaps"
-                    Dim elenco_ricordi() As Data.DataRow = DBDataSet.Tables("CalibrationMaps").Select("CalibrationTypeID='" & descrittore & "'")
+                    Dim elenco_ricordi() As Data.DataRow = DeviceDataSet.Tables("CalibrationMaps").Select("CalibrationTypeID='" & descrittore & "'")
                     Dim t As Integer = 0
 Tabella_ricerca_ricordo4:
                     If t < elenco_ricordi.Length Then
@@ -928,7 +928,7 @@ Tabella_ricerca_ricordo4:
                         End If
                     End If
                 Case "CalibrationCuboids"
-                    Dim elenco_ricordi() As Data.DataRow = DBDataSet.Tables("CalibrationCuboids").Select("CalibrationTypeID='" & descrittore & "'")
+                    Dim elenco_ricordi() As Data.DataRow = DeviceDataSet.Tables("CalibrationCuboids").Select("CalibrationTypeID='" & descrittore & "'")
                     For Each ricordo As DataRow In elenco_ricordi
                         If CInt(ricordo("OffsetByte")) = offsette Then
                             Call AggiungiNomeGruppoInElemento(ricordo, nuovoGruppone)
@@ -984,7 +984,7 @@ Tabella_ricerca_ricordo4:
             Dim tabella As String = Lista.Rows(indexriga).Cells("TableName").Value.ToString()
             Select Case tabella
                 Case "Channels"
-                    Dim elenco_ricordi() As Data.DataRow = DBDataSet.Tables("Channels").Select
+                    Dim elenco_ricordi() As Data.DataRow = DeviceDataSet.Tables("Channels").Select
                     Dim t As Integer = 0
 Tabella_ricerca_ricordo:
                     If t < elenco_ricordi.Length Then
@@ -1000,7 +1000,7 @@ Tabella_ricerca_ricordo:
                         End If
                     End If
                 Case "CalibrationValues"
-                    Dim elenco_ricordi() As Data.DataRow = DBDataSet.Tables("CalibrationValues").Select("CalibrationTypeID='" & descrittore & "'")
+                    Dim elenco_ricordi() As Data.DataRow = DeviceDataSet.Tables("CalibrationValues").Select("CalibrationTypeID='" & descrittore & "'")
                     Dim t As Integer = 0
 Tabella_ricerca_ricordo2:
                     If t < elenco_ricordi.Length Then
@@ -1014,7 +1014,7 @@ Tabella_ricerca_ricordo2:
                     End If
 
                 Case "CalibrationCurves"
-                    Dim elenco_ricordi() As Data.DataRow = DBDataSet.Tables("CalibrationCurves").Select("CalibrationTypeID='" & descrittore & "'")
+                    Dim elenco_ricordi() As Data.DataRow = DeviceDataSet.Tables("CalibrationCurves").Select("CalibrationTypeID='" & descrittore & "'")
                     Dim t As Integer = 0
 Tabella_ricerca_ricordo3:
                     If t < elenco_ricordi.Length Then
@@ -1027,7 +1027,7 @@ Tabella_ricerca_ricordo3:
                         End If
                     End If
                 Case "CalibrationMaps"
-                    Dim elenco_ricordi() As Data.DataRow = DBDataSet.Tables("CalibrationMaps").Select("CalibrationTypeID='" & descrittore & "'")
+                    Dim elenco_ricordi() As Data.DataRow = DeviceDataSet.Tables("CalibrationMaps").Select("CalibrationTypeID='" & descrittore & "'")
                     Dim t As Integer = 0
 Tabella_ricerca_ricordo4:
                     If t < elenco_ricordi.Length Then
@@ -1040,7 +1040,7 @@ Tabella_ricerca_ricordo4:
                         End If
                     End If
                 Case "CalibrationCuboids"
-                    Dim elenco_ricordi() As Data.DataRow = DBDataSet.Tables("CalibrationCuboids").Select("CalibrationTypeID='" & descrittore & "'")
+                    Dim elenco_ricordi() As Data.DataRow = DeviceDataSet.Tables("CalibrationCuboids").Select("CalibrationTypeID='" & descrittore & "'")
                     For Each ricordo As DataRow In elenco_ricordi
                         If CInt(ricordo("OffsetByte")) = offsette Then
                             If Lista.Name = GroupRelatedObjectsList.Name Then SostituisciNomeGruppoInElemento(ricordo, vecchioGruppone, Nuovogruppo) Else If Lista.Name = GroupFreeObjectsList.Name Then AggiungiNomeGruppoInElemento(ricordo, Nuovogruppo)
@@ -1149,17 +1149,17 @@ Tabella_ricerca_ricordo4:
         GetFirstInstance.Enabled = False
         ' The sorted copy is written back into the original, so the table's physical row order
         ' changes, not only the view.
-        Dim nuovatabella As DataTable = DBDataSet.Tables("Groups").Copy
-        CopyTables(DBDataSet.Tables("Groups"), nuovatabella, "")
+        Dim nuovatabella As DataTable = DeviceDataSet.Tables("Groups").Copy
+        CopyTables(DeviceDataSet.Tables("Groups"), nuovatabella, "")
         ' The sort is always ascending on the clicked column's DataPropertyName.
         SortDataTable(nuovatabella, nomecolonna, " ASC")
-        DBDataSet.Tables("Groups").Clear()
-        CopyTables(nuovatabella, DBDataSet.Tables("Groups"), "")
-        DBDataSet.Tables("Groups").DefaultView.Sort = nomecolonna
+        DeviceDataSet.Tables("Groups").Clear()
+        CopyTables(nuovatabella, DeviceDataSet.Tables("Groups"), "")
+        DeviceDataSet.Tables("Groups").DefaultView.Sort = nomecolonna
         Call SegnalaModificaDati(True)
         ' AcceptChanges clears the Added state the refill leaves on every row.
         ' SegnalaModificaDati, just above, is what marks the data as changed.
-        DBDataSet.Tables("Groups").AcceptChanges()
+        DeviceDataSet.Tables("Groups").AcceptChanges()
         Call AggiornaVisualizzazioneDati()
         Call SistemaAspettoTabellaGruppi()
 
@@ -1185,8 +1185,8 @@ Tabella_ricerca_ricordo4:
                             ContextMenuStrip1.Items.Clear()
                             ' The free list also offers the current group directly, besides the
                             ' list of other groups.
-                            ContextMenuStrip1.Items.Add(GetRunTimeCommonLabel("frmDeviceEditor", "MENU_MOVEITEMTOCURRENTGROUP", Nothing), Nothing, AddressOf spostaingruppocorrente_Click)
-                            Dim c2 As ToolStripMenuItem = New ToolStripMenuItem(GetRunTimeCommonLabel("frmDeviceEditor", "MENU_MOVEITEMTOGROUP", Nothing))
+                            ContextMenuStrip1.Items.Add(GetLangItem("frmDeviceEditor", "MENU_MOVEITEMTOCURRENTGROUP", Nothing), Nothing, AddressOf spostaingruppocorrente_Click)
+                            Dim c2 As ToolStripMenuItem = New ToolStripMenuItem(GetLangItem("frmDeviceEditor", "MENU_MOVEITEMTOGROUP", Nothing))
                             ContextMenuStrip1.Items.Add(c2)
                             Dim Ricordo As DataRow = CType(GroupsNavigator.BindingSource.Current, System.Data.DataRowView).Row
                             Dim GroupID As String = Ricordo("ID")

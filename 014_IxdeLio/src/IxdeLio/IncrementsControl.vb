@@ -13,9 +13,9 @@ Public Class IncrementsControl
         Carico_lingua_form(DbLingue, LinguaCorrente, Me, "frmDeviceEditor", True)
         IncrementsNavigator.Visible = True
         ' Set after Carico_lingua_form, so these texts are the ones that remain on the buttons.
-        Increments_Navigator_Aggiungi.Text = LINGUA_generica(FormDeviceEditor.Name, "BUTTON_COMMON_ADD", Nothing)
-        Increments_Navigator_Elimina.Text = LINGUA_generica(FormDeviceEditor.Name, "BUTTON_COMMON_DELETE", Nothing)
-        Increments_Navigator_EliminaInutilizzati.Text = LINGUA_generica(FormDeviceEditor.Name, "BUTTON_COMMON_DELETE_UNUSED", Nothing)
+        Increments_Navigator_Aggiungi.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_ADD", Nothing)
+        Increments_Navigator_Elimina.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE", Nothing)
+        Increments_Navigator_EliminaInutilizzati.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE_UNUSED", Nothing)
         ImpostaNavigatore(IncrementsNavigator)
     End Sub
 
@@ -82,7 +82,7 @@ Public Class IncrementsControl
     End Sub
 
     Private Sub IncrementsControl_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
-        Me.cerca.ToolTipText = LINGUA_generica("frmDeviceEditor", "TXT35", Nothing)
+        Me.cerca.ToolTipText = GetLangItem("frmDeviceEditor", "TXT35", Nothing)
     End Sub
 
     Private Sub RICERCATO_Increment_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles RICERCATO_Increment.KeyDown
@@ -273,13 +273,13 @@ Public Class IncrementsControl
         IncrementRelatedObjectsList.Columns.Clear()
 
         'definizione colonne
-        IncrementRelatedObjectsList.Columns.Add("FactoryName", LINGUA_generica("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing))
+        IncrementRelatedObjectsList.Columns.Add("FactoryName", GetLangItem("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing))
         ' TableName and DimensionIndex are hidden keys read back by AttivaOggetto and
         ' spostainIncremento_Click. The translated columns are for display only.
         IncrementRelatedObjectsList.Columns.Add("TableName", "")
         IncrementRelatedObjectsList.Columns("TableName").Visible = False
 
-        IncrementRelatedObjectsList.Columns.Add("TableTranslatedName", LINGUA_generica("frmDeviceEditor", "LABEL_X_CONTAINERNAME", Nothing))
+        IncrementRelatedObjectsList.Columns.Add("TableTranslatedName", GetLangItem("frmDeviceEditor", "LABEL_X_CONTAINERNAME", Nothing))
 
         IncrementRelatedObjectsList.Columns.Add("DimensionIndex", "")
         IncrementRelatedObjectsList.Columns("DimensionIndex").ValueType = Type.GetType("System.Int16")
@@ -287,8 +287,8 @@ Public Class IncrementsControl
 
         IncrementRelatedObjectsList.Columns.Add("DimensionIndexTranslatedName", "")
 
-        IncrementRelatedObjectsList.Columns.Add("Descriptor", LINGUA_generica("frmDeviceEditor", "LABEL_X_DESCRIPTORNAME", Nothing))
-        IncrementRelatedObjectsList.Columns.Add("Offset", LINGUA_generica("frmDeviceEditor", "LABEL_X_RELATIVEADDRESS", Nothing))
+        IncrementRelatedObjectsList.Columns.Add("Descriptor", GetLangItem("frmDeviceEditor", "LABEL_X_DESCRIPTORNAME", Nothing))
+        IncrementRelatedObjectsList.Columns.Add("Offset", GetLangItem("frmDeviceEditor", "LABEL_X_RELATIVEADDRESS", Nothing))
 
         ' The grid is hidden and autosize is off while filling, so columns are measured once, at
         ' the end.
@@ -328,25 +328,25 @@ Public Class IncrementsControl
                                 IncrementRelatedObjectsList.Rows(index).Cells("Descriptor").Value = element.Descriptor
                                 Select Case element.TableName
                                     Case "Channels"
-                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = LINGUA_generica("frmDeviceEditor", "TAB_CHANNELS", Nothing)
+                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_CHANNELS", Nothing)
                                         ' Channels report AddrOff. Every calibration table reports
                                         ' AddrOff_Byte, which AttivaOggetto compares with
                                         ' OffsetByte.
                                         IncrementRelatedObjectsList.Rows(index).Cells("Offset").Value = element.AddrOff
                                     Case "CalibrationValues"
-                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = LINGUA_generica("frmDeviceEditor", "TAB_VALUES", Nothing)
+                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_VALUES", Nothing)
                                         IncrementRelatedObjectsList.Rows(index).Cells("Offset").Value = element.AddrOff_Byte
                                     Case "CalibrationCurves"
-                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = LINGUA_generica("frmDeviceEditor", "TAB_CURVES", Nothing)
+                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_CURVES", Nothing)
                                         IncrementRelatedObjectsList.Rows(index).Cells("Offset").Value = element.AddrOff_Byte
                                     Case "CalibrationMaps"
-                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = LINGUA_generica("frmDeviceEditor", "TAB_MAPS", Nothing)
+                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_MAPS", Nothing)
                                         IncrementRelatedObjectsList.Rows(index).Cells("Offset").Value = element.AddrOff_Byte
                                     Case "CalibrationCuboids"
-                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = LINGUA_generica("frmDeviceEditor", "TAB_CUBOIDS", Nothing)
+                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_CUBOIDS", Nothing)
                                         IncrementRelatedObjectsList.Rows(index).Cells("Offset").Value = element.AddrOff_Byte
                                     Case "CalibrationSharedAxes"
-                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = LINGUA_generica("frmDeviceEditor", "TAB_SHAREDAXES", Nothing)
+                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_SHAREDAXES", Nothing)
                                         IncrementRelatedObjectsList.Rows(index).Cells("Offset").Value = element.AddrOff_Byte
                                 End Select
                                 IncrementRelatedObjectsList.Rows(index).Cells("DimensionIndex").Value = element.DimIndex
@@ -354,13 +354,13 @@ Public Class IncrementsControl
                                 ' value gets an empty label.
                                 Select Case element.DimIndex
                                     Case 0
-                                        IncrementRelatedObjectsList.Rows(index).Cells("DimensionIndexTranslatedName").Value = LINGUA_generica("frmDeviceEditor", "TAB_C_VAR", Nothing)
+                                        IncrementRelatedObjectsList.Rows(index).Cells("DimensionIndexTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_C_VAR", Nothing)
                                     Case 1
-                                        IncrementRelatedObjectsList.Rows(index).Cells("DimensionIndexTranslatedName").Value = LINGUA_generica("frmDeviceEditor", "TAB_C_BP1", Nothing)
+                                        IncrementRelatedObjectsList.Rows(index).Cells("DimensionIndexTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_C_BP1", Nothing)
                                     Case 2
-                                        IncrementRelatedObjectsList.Rows(index).Cells("DimensionIndexTranslatedName").Value = LINGUA_generica("frmDeviceEditor", "TAB_C_BP2", Nothing)
+                                        IncrementRelatedObjectsList.Rows(index).Cells("DimensionIndexTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_C_BP2", Nothing)
                                     Case 3
-                                        IncrementRelatedObjectsList.Rows(index).Cells("DimensionIndexTranslatedName").Value = LINGUA_generica("frmDeviceEditor", "TAB_C_BP3", Nothing)
+                                        IncrementRelatedObjectsList.Rows(index).Cells("DimensionIndexTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_C_BP3", Nothing)
                                     Case Else
                                         IncrementRelatedObjectsList.Rows(index).Cells("DimensionIndexTranslatedName").Value = ""
                                 End Select
@@ -470,8 +470,8 @@ Public Class IncrementsControl
             ' and CalibrationSharedAxes do nothing.
             Select Case table_name
                 Case "CalibrationCurves"
-                    FormDeviceEditor.MainTabs.SelectedTab = FormDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
-                    FormDeviceEditor.TabCalibrationsObjects.SelectedTab = FormDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCurves")
+                    frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
+                    frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCurves")
                     ' Selects the first row whose OffsetByte equals the grid's Offset, then the
                     ' tab for the dimension.
                     For k = 0 To GetTabCurve().MyNavigator.BindingSource.Count - 1
@@ -483,8 +483,8 @@ Public Class IncrementsControl
                         End If
                     Next
                 Case "CalibrationMaps"
-                    FormDeviceEditor.MainTabs.SelectedTab = FormDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
-                    FormDeviceEditor.TabCalibrationsObjects.SelectedTab = FormDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationMaps")
+                    frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
+                    frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationMaps")
                     For k = 0 To GetTabMap().MyNavigator.BindingSource.Count - 1
                         Dim drv As DataRow = CType(GetTabMap().MyNavigator.BindingSource.List(k), System.Data.DataRowView).Row
                         If CType(drv("OffsetByte"), Integer) = OffsetAddress Then
@@ -494,8 +494,8 @@ Public Class IncrementsControl
                         End If
                     Next
                 Case "CalibrationCuboids"
-                    FormDeviceEditor.MainTabs.SelectedTab = FormDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
-                    FormDeviceEditor.TabCalibrationsObjects.SelectedTab = FormDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCuboids")
+                    frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
+                    frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCuboids")
                     For k = 0 To GetTabCuboids().MyNavigator.BindingSource.Count - 1
                         Dim drv As DataRow = CType(GetTabCuboids().MyNavigator.BindingSource.List(k), System.Data.DataRowView).Row
                         If CType(drv("OffsetByte"), Integer) = OffsetAddress Then
@@ -517,7 +517,7 @@ Public Class IncrementsControl
     Private Sub Increments_Navigator_EliminaInutilizzati_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Increments_Navigator_EliminaInutilizzati.Click
         ' The editor stays disabled, with the wait cursor shown, until the commit and refresh
         ' below have run.
-        FormDeviceEditor.Enabled = False
+        frmDeviceEditor.Enabled = False
         Me.Cursor = Cursors.WaitCursor
         Dim bConsump As Boolean
 
@@ -550,7 +550,7 @@ Public Class IncrementsControl
         CaricaDatiIncremento()
         AggiornaListaIncrementCollegati()
         Me.Cursor = Cursors.Default
-        FormDeviceEditor.Enabled = True
+        frmDeviceEditor.Enabled = True
 
     End Sub
 
@@ -567,7 +567,7 @@ Public Class IncrementsControl
                             ' The menu is rebuilt on each right click, so it lists the increments
                             ' as they are now.
                             ContextMenuStrip1.Items.Clear()
-                            Dim Item1 As New System.Windows.Forms.ToolStripMenuItem(LINGUA_generica("frmDeviceEditor", "MENU_MOVEITEMTOIncrement", Nothing))
+                            Dim Item1 As New System.Windows.Forms.ToolStripMenuItem(GetLangItem("frmDeviceEditor", "MENU_MOVEITEMTOIncrement", Nothing))
                             ContextMenuStrip1.Items.Add(Item1)
 
                             ' define the underlying data row 

@@ -27,18 +27,18 @@ Partial Public Class ScalingsControl
         ScalingRelatedObjectsList.Visible = False
         ScalingRelatedObjectsList.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
 
-        Dim sChannels As String = mLX("frmDeviceEditor", "TAB_CHANNELS", Nothing)
-        Dim sVirtualChannels As String = mLX("frmDeviceEditor", "TAB_VIRTUALCHANNELS", Nothing)
-        Dim sValues As String = mLX("frmDeviceEditor", "TAB_VALUES", Nothing)
-        Dim sAxes As String = mLX("frmDeviceEditor", "TAB_SHAREDAXES", Nothing)
-        Dim sCurves As String = mLX("frmDeviceEditor", "TAB_CURVES", Nothing)
-        Dim sMaps As String = mLX("frmDeviceEditor", "TAB_MAPS", Nothing)
-        Dim sCuboids As String = mLX("frmDeviceEditor", "TAB_CUBOIDS", Nothing)
+        Dim sChannels As String = GetLangItem("frmDeviceEditor", "TAB_CHANNELS", Nothing)
+        Dim sVirtualChannels As String = GetLangItem("frmDeviceEditor", "TAB_VIRTUALCHANNELS", Nothing)
+        Dim sValues As String = GetLangItem("frmDeviceEditor", "TAB_VALUES", Nothing)
+        Dim sAxes As String = GetLangItem("frmDeviceEditor", "TAB_SHAREDAXES", Nothing)
+        Dim sCurves As String = GetLangItem("frmDeviceEditor", "TAB_CURVES", Nothing)
+        Dim sMaps As String = GetLangItem("frmDeviceEditor", "TAB_MAPS", Nothing)
+        Dim sCuboids As String = GetLangItem("frmDeviceEditor", "TAB_CUBOIDS", Nothing)
 
-        Dim sC_var As String = mLX("frmDeviceEditor", "TAB_C_VAR", Nothing)
-        Dim sC_BP1 As String = mLX("frmDeviceEditor", "TAB_C_BP1", Nothing)
-        Dim sC_BP2 As String = mLX("frmDeviceEditor", "TAB_C_BP2", Nothing)
-        Dim sC_BP3 As String = mLX("frmDeviceEditor", "TAB_C_BP3", Nothing)
+        Dim sC_var As String = GetLangItem("frmDeviceEditor", "TAB_C_VAR", Nothing)
+        Dim sC_BP1 As String = GetLangItem("frmDeviceEditor", "TAB_C_BP1", Nothing)
+        Dim sC_BP2 As String = GetLangItem("frmDeviceEditor", "TAB_C_BP2", Nothing)
+        Dim sC_BP3 As String = GetLangItem("frmDeviceEditor", "TAB_C_BP3", Nothing)
 
         Dim oDataTable As New DataTable
         oDataTable.Columns.Add("FactoryName", Type.GetType("System.String"))
@@ -117,14 +117,14 @@ Partial Public Class ScalingsControl
                         ' The table is bound even when no related objects were found, so the grid
                         ' is emptied rather than left showing the previous scaling's objects.
                         ScalingRelatedObjectsList.DataSource = oDataTable
-                        ScalingRelatedObjectsList.Columns("FactoryName").HeaderText = mLX("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing)
+                        ScalingRelatedObjectsList.Columns("FactoryName").HeaderText = GetLangItem("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing)
                         ScalingRelatedObjectsList.Columns("TableName").Visible = False
-                        ScalingRelatedObjectsList.Columns("TableTranslatedName").HeaderText = mLX("frmDeviceEditor", "LABEL_X_CONTAINERNAME", Nothing)
+                        ScalingRelatedObjectsList.Columns("TableTranslatedName").HeaderText = GetLangItem("frmDeviceEditor", "LABEL_X_CONTAINERNAME", Nothing)
                         ScalingRelatedObjectsList.Columns("DimensionIndex").Visible = False
                         ScalingRelatedObjectsList.Columns("DimensionIndexTranslatedName").HeaderText = ""
 
-                        ScalingRelatedObjectsList.Columns("Descriptor").HeaderText = mLX("frmDeviceEditor", "LABEL_X_DESCRIPTORNAME", Nothing)
-                        ScalingRelatedObjectsList.Columns("Offset").HeaderText = mLX("frmDeviceEditor", "LABEL_X_RELATIVEADDRESS", Nothing)
+                        ScalingRelatedObjectsList.Columns("Descriptor").HeaderText = GetLangItem("frmDeviceEditor", "LABEL_X_DESCRIPTORNAME", Nothing)
+                        ScalingRelatedObjectsList.Columns("Offset").HeaderText = GetLangItem("frmDeviceEditor", "LABEL_X_RELATIVEADDRESS", Nothing)
 
                         ScalingRelatedObjectsList.Columns("FactoryName").AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
 
@@ -331,7 +331,7 @@ Partial Public Class ScalingsControl
     End Sub
 
     Private Sub cerca_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
-        cerca.ToolTipText = mLX("frmDeviceEditor", "TXT35", Nothing)
+        cerca.ToolTipText = GetLangItem("frmDeviceEditor", "TXT35", Nothing)
     End Sub
 
     Private Sub RICERCATO_Scaling_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles RICERCATO_Scaling.KeyDown

@@ -30,7 +30,7 @@ Partial Public Class ScalingsControl
                     Case "Channels"
                         ' The main tab is switched before the navigator position is set, so the
                         ' target list is on screen when its row changes.
-                        CommonModule.MainFrame.MainTabs.SelectedTab = CommonModule.MainFrame.MainTabs.TabPages("TabPageChannels")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageChannels")
                         For I As Integer = 0 To CommonModule.GetChannelsListControl().ChannelsNavigator.BindingSource.Count - 1
                             Dim RowLetta As DataRow = DirectCast(CommonModule.GetChannelsListControl().ChannelsNavigator.BindingSource.List(I), DataRowView).Row
                             ' Channels are matched on TabAdr, calibration objects on OffsetByte.
@@ -43,10 +43,10 @@ Partial Public Class ScalingsControl
                         Next
                     Case "VirtualChannels"
                         ' Virtual channels only get their tab selected; no row is positioned.
-                        CommonModule.MainFrame.MainTabs.SelectedTab = CommonModule.MainFrame.MainTabs.TabPages("TabPageVirtualChannels")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageVirtualChannels")
                     Case "CalibrationValues"
-                        CommonModule.MainFrame.MainTabs.SelectedTab = CommonModule.MainFrame.MainTabs.TabPages("TabPageCalibrations")
-                        CommonModule.MainFrame.TabCalibrationsObjects.SelectedTab = CommonModule.MainFrame.TabCalibrationsObjects.TabPages("TabPageCalibrationValues")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
+                        frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationValues")
                         For I As Integer = 0 To CommonModule.GetCalibrationValuesControl().Values_Navigator.BindingSource.Count - 1
                             Dim RowLetta As DataRow = DirectCast(CommonModule.GetCalibrationValuesControl().Values_Navigator.BindingSource.List(I), DataRowView).Row
                             If CInt(RowLetta("OffsetByte")) = OffsetOggetto Then
@@ -55,8 +55,8 @@ Partial Public Class ScalingsControl
                             End If
                         Next
                     Case "CalibrationCurves"
-                        CommonModule.MainFrame.MainTabs.SelectedTab = CommonModule.MainFrame.MainTabs.TabPages("TabPageCalibrations")
-                        CommonModule.MainFrame.TabCalibrationsObjects.SelectedTab = CommonModule.MainFrame.TabCalibrationsObjects.TabPages("TabPageCalibrationCurves")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
+                        frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCurves")
                         For I As Integer = 0 To CommonModule.GetCalibrationCurvesControl().MyNavigator.BindingSource.Count - 1
                             Dim RowLetta As DataRow = DirectCast(CommonModule.GetCalibrationCurvesControl().MyNavigator.BindingSource.List(I), DataRowView).Row
                             If CInt(RowLetta("OffsetByte")) = OffsetOggetto Then
@@ -68,8 +68,8 @@ Partial Public Class ScalingsControl
                             End If
                         Next
                     Case "CalibrationMaps"
-                        CommonModule.MainFrame.MainTabs.SelectedTab = CommonModule.MainFrame.MainTabs.TabPages("TabPageCalibrations")
-                        CommonModule.MainFrame.TabCalibrationsObjects.SelectedTab = CommonModule.MainFrame.TabCalibrationsObjects.TabPages("TabPageCalibrationMaps")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
+                        frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationMaps")
                         For I As Integer = 0 To CommonModule.GetCalibrationMapsControl().MyNavigator.BindingSource.Count - 1
                             Dim RowLetta As DataRow = DirectCast(CommonModule.GetCalibrationMapsControl().MyNavigator.BindingSource.List(I), DataRowView).Row
                             If CInt(RowLetta("OffsetByte")) = OffsetOggetto Then
@@ -79,8 +79,8 @@ Partial Public Class ScalingsControl
                             End If
                         Next
                     Case "CalibrationCuboids"
-                        CommonModule.MainFrame.MainTabs.SelectedTab = CommonModule.MainFrame.MainTabs.TabPages("TabPageCalibrations")
-                        CommonModule.MainFrame.TabCalibrationsObjects.SelectedTab = CommonModule.MainFrame.TabCalibrationsObjects.TabPages("TabPageCalibrationCuboids")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
+                        frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCuboids")
                         For I As Integer = 0 To CommonModule.GetCalibrationCuboidsControl().MyNavigator.BindingSource.Count - 1
                             Dim RowLetta As DataRow = DirectCast(CommonModule.GetCalibrationCuboidsControl().MyNavigator.BindingSource.List(I), DataRowView).Row
                             If CInt(RowLetta("OffsetByte")) = OffsetOggetto Then
@@ -90,11 +90,11 @@ Partial Public Class ScalingsControl
                             End If
                         Next
                     Case "CalibrationSharedAxes"
-                        CommonModule.MainFrame.MainTabs.SelectedTab = CommonModule.MainFrame.MainTabs.TabPages("TabPageCalibrations")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         ' The shared axes tab may be missing, so nothing is selected or searched
                         ' when it is absent.
-                        If CommonModule.MainFrame.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes") IsNot Nothing Then
-                            CommonModule.MainFrame.TabCalibrationsObjects.SelectedTab = CommonModule.MainFrame.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes")
+                        If frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes") IsNot Nothing Then
+                            frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes")
                             For I As Integer = 0 To CommonModule.GetCalibrationSharedAxesControl().MyNavigator.BindingSource.Count - 1
                                 Dim RowLetta As DataRow = DirectCast(CommonModule.GetCalibrationSharedAxesControl().MyNavigator.BindingSource.List(I), DataRowView).Row
                                 If CInt(RowLetta("OffsetByte")) = OffsetOggetto Then
@@ -124,7 +124,7 @@ sender As Object, e As KeyEventArgs
     Private Sub LBI0JyLwC4J(sender As Object, e As EventArgs) Handles Scalings_Navigator_EliminaInutilizzati.Click
         ' The main window is disabled and the wait cursor is shown for the whole removal, then
         ' both are restored.
-        CommonModule.MainFrame.Enabled = False
+        frmDeviceEditor.Enabled = False
         Me.Cursor = Cursors.WaitCursor
         ' The dataset is closed and reinitialised before unused scalings are removed. The scaling
         ' data and the related-object list are reloaded afterwards, so the panel shows the state
@@ -136,7 +136,7 @@ sender As Object, e As KeyEventArgs
         CaricaDatiScala()
         AggiornaListaScalingCollegati()
         Me.Cursor = Cursors.Default
-        CommonModule.MainFrame.Enabled = True
+        frmDeviceEditor.Enabled = True
 
     End Sub
     Public Sub RegolaLayoutScalature()
@@ -232,7 +232,7 @@ sender As Object, e As KeyEventArgs
         ' type, there is no fallback to index 0 if the stored mode is not found.
         CommonModule.GetScalingsControl().LimitModeList.Items.Clear()
         For I = 0 To 2
-            CommonModule.GetScalingsControl().LimitModeList.Items.Add(Trim(CStr(I)) & " -> " & CommonModule.GetText(CommonModule.MainFrame.Name, "LISTLIMITLINK" & Trim(Str(I)), Nothing))
+            CommonModule.GetScalingsControl().LimitModeList.Items.Add(Trim(CStr(I)) & " -> " & GetLangItem(frmDeviceEditor.Name, "LISTLIMITLINK" & Trim(Str(I)), Nothing))
         Next
         Dim LimitMode As Integer
         LimitMode = CInt(Val(RowLetta("LimitMode")))
@@ -243,7 +243,7 @@ sender As Object, e As KeyEventArgs
         ' Same fixed 0 to 2 pattern, with texts from LISTEQSRM0..2 for the range correction mode
         ' of equally spaced breakpoints.
         For I = 0 To 2
-            CommonModule.GetScalingsControl().BPRANGEList.Items.Add(Trim(CStr(I)) & " -> " & CommonModule.GetText(CommonModule.MainFrame.Name, "LISTEQSRM" & Trim(Str(I)), Nothing))
+            CommonModule.GetScalingsControl().BPRANGEList.Items.Add(Trim(CStr(I)) & " -> " & GetLangItem(frmDeviceEditor.Name, "LISTEQSRM" & Trim(Str(I)), Nothing))
         Next
         Dim BPRANGE As Integer
         BPRANGE = CInt(Val(RowLetta("RangeCorrectionModeForEquiSpacedBP")))

@@ -20,11 +20,11 @@ Public Class TypesControl
         TypesNavigator.Visible = True ' non cancellare
         ' These toolbar texts are set after the form language is loaded, so these translations are
         ' the ones that stay.
-        EsportaADES.Text = TraduciTesto(FrmEditorCorrente.Name, "CMD40", Nothing)
-        ImportaDES.Text = TraduciTesto(FrmEditorCorrente.Name, "CMD42", Nothing)
-        EsportaACSV.Text = TraduciTesto(FrmEditorCorrente.Name, "CMD49", Nothing)
-        AggiungiNuovoDescrittore.Text = TraduciTesto(FrmEditorCorrente.Name, "BUTTON_COMMON_ADD", Nothing)
-        EliminaDescrittore.Text = TraduciTesto(FrmEditorCorrente.Name, "BUTTON_COMMON_DELETE", Nothing)
+        EsportaADES.Text = GetLangItem(frmDeviceEditor.Name, "CMD40", Nothing)
+        ImportaDES.Text = GetLangItem(frmDeviceEditor.Name, "CMD42", Nothing)
+        EsportaACSV.Text = GetLangItem(frmDeviceEditor.Name, "CMD49", Nothing)
+        AggiungiNuovoDescrittore.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_ADD", Nothing)
+        EliminaDescrittore.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE", Nothing)
     End Sub
 
     Private Sub ImportaDES_Click(sender As Object, e As EventArgs) Handles ImportaDES.Click
@@ -130,7 +130,7 @@ Public Class TypesControl
     Private Sub TYPE_CATEGORY_TextChanged(sender As Object, e As EventArgs) Handles TYPE_CATEGORY.TextChanged
         ' The translation key is "LISTCATEGORY" followed by the trimmed category, so "2" looks up
         ' "LISTCATEGORY2".
-        TYPE_CATEGORY_TRANSLATION.Text = TraduciTesto("frmDeviceEditor", "LISTCATEGORY" & Trim(TYPE_CATEGORY.Text), Nothing)
+        TYPE_CATEGORY_TRANSLATION.Text = GetLangItem("frmDeviceEditor", "LISTCATEGORY" & Trim(TYPE_CATEGORY.Text), Nothing)
     End Sub
 
     Private Sub Types_Navigator_Text_TextChanged(sender As Object, e As EventArgs) Handles Types_Navigator_Text.TextChanged
@@ -175,7 +175,7 @@ Public Class TypesControl
                                 TYPE_MAXSIZE,
                                 False, "",
                                 False, False) Then
-            FrmEditorCorrente.Enabled = False
+            frmDeviceEditor.Enabled = False
             AggiornaHeader()
             If VisibilitaVersioneAvanzata Then
                 forza_date_frmimp(False, False, FlagForzatura)
@@ -183,7 +183,7 @@ Public Class TypesControl
 
                 AggiornaVariabileName(ut, False, False, "", False, True)
             End If
-            FrmEditorCorrente.Enabled = True
+            frmDeviceEditor.Enabled = True
         End If
         Datarow = CType(TypesNavigator.BindingSource.Current, DataRowView).Row
         Aggiorna_visualizzazione_singolo_record(Datarow)
@@ -338,8 +338,8 @@ Public Class TypesControl
         Dim StringaVariabile As String = ""
         Dim mFrm As New FrmListaStringhePlain
         EvneZa.Carico_lingua_form(FORM_NAME_DEV_EDITOR, gLanguageTable, mFrm, "frmListaStringhePlain", True)
-        mFrm.InizializzaRicerca(TraduciTesto("frmListaStringhePlain", "SearchText", Nothing))
-        mFrm.Text = TraduciTesto("frmDeviceEditor", "LISTTITLE_SYMBOL_ID", Nothing)
+        mFrm.InizializzaRicerca(GetLangItem("frmListaStringhePlain", "SearchText", Nothing))
+        mFrm.Text = GetLangItem("frmDeviceEditor", "LISTTITLE_SYMBOL_ID", Nothing)
 
         Dim indirizzo As Integer
         Dim start As String = ""

@@ -29,15 +29,15 @@ Partial Class Values_Control
         RICERCATO_Value.ToolTipText = UnitInputSpecString
         InitSearchControl(Me)
 
-        Carico_lingua_form(CUSTOM_MODULE_NAME, TRASLATION_FILE_NAME, Me, ML_Form.Name, True)
+        Carico_lingua_form(CUSTOM_MODULE_NAME, TRASLATION_FILE_NAME, Me, frmDeviceEditor.Name, True)
 
         Values_Navigator.Visible = True
-        Values_Pulsante_validazione.Text = ML_Label(ML_Form.Name, "CMD45", Nothing)
-        Values_pulsante_eredita.Text = ML_Label(ML_Form.Name, "BUTTON_COMMON_INHERITS", Nothing)
-        Values_Pulsante_Aggiungi.Text = ML_Label(ML_Form.Name, "BUTTON_COMMON_ADD", Nothing)
-        Values_Pulsante_CompleteWithDevice.Text = ML_Label(ML_Form.Name, "BUTTON_COMMON_ADD_FROM_ANOTHER_DEVICE", Nothing)
-        Values_pulsante_Esporta.Text = ML_Label(ML_Form.Name, "BUTTON_COMMON_EXPORT", Nothing)
-        Values_Pulsante_Elimina.Text = ML_Label(ML_Form.Name, "BUTTON_COMMON_DELETE", Nothing)
+        Values_Pulsante_validazione.Text = GetLangItem(frmDeviceEditor.Name, "CMD45", Nothing)
+        Values_pulsante_eredita.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_INHERITS", Nothing)
+        Values_Pulsante_Aggiungi.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_ADD", Nothing)
+        Values_Pulsante_CompleteWithDevice.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_ADD_FROM_ANOTHER_DEVICE", Nothing)
+        Values_pulsante_Esporta.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_EXPORT", Nothing)
+        Values_Pulsante_Elimina.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE", Nothing)
 
         SetDayOfTheWeekToComponent(Values_Navigator)
 
@@ -64,49 +64,49 @@ Partial Class Values_Control
         End If
 
         '**** variabli
-        ValuesBar.Init(ML_Label("frmDeviceEditor", "LABEL_CH_PROPERTYMAINBAND", Nothing), 1, SHORT_PRE_VALUES_TABNAME)
+        ValuesBar.Init(GetLangItem("frmDeviceEditor", "LABEL_CH_PROPERTYMAINBAND", Nothing), 1, SHORT_PRE_VALUES_TABNAME)
 
         Dim tmpPropertyGroups = New Dictionary(Of Integer, propertyGroup)
         Dim tmpPropertyItems As Dictionary(Of Integer, propertyItem)
         '---------- tab generali--------
         tmpPropertyItems = New Dictionary(Of Integer, propertyItem)
-        tmpPropertyItems.Add(0, New propertyItem("FactoryName", ML_Label("frmDeviceEditor", "LABEL_CH_FACTORYNAME", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor))
-        tmpPropertyItems.Add(30, New propertyItem("Type", ML_Label("frmDeviceEditor", "LABEL_C_TYPE", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckComboBox, Nothing, Nothing, TypeNameList, True, True))
-        tmpPropertyItems.Add(31, New propertyItem("SubType", ML_Label("frmDeviceEditor", "LABEL_C_SUBTYPE", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckComboBox, Nothing, Nothing, SubTypeNameList, True, True))
-        tmpPropertyItems.Add(1, New propertyItem("Address", ML_Label("frmDeviceEditor", "LABEL_CH_ADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.nCheckBox, Nothing, Nothing, Nothing, False, enableASAP2, ValuesBar.EnabledControlForeColor))
+        tmpPropertyItems.Add(0, New propertyItem("FactoryName", GetLangItem("frmDeviceEditor", "LABEL_CH_FACTORYNAME", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor))
+        tmpPropertyItems.Add(30, New propertyItem("Type", GetLangItem("frmDeviceEditor", "LABEL_C_TYPE", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckComboBox, Nothing, Nothing, TypeNameList, True, True))
+        tmpPropertyItems.Add(31, New propertyItem("SubType", GetLangItem("frmDeviceEditor", "LABEL_C_SUBTYPE", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckComboBox, Nothing, Nothing, SubTypeNameList, True, True))
+        tmpPropertyItems.Add(1, New propertyItem("Address", GetLangItem("frmDeviceEditor", "LABEL_CH_ADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.nCheckBox, Nothing, Nothing, Nothing, False, enableASAP2, ValuesBar.EnabledControlForeColor))
         Dim nBitMin As Double = 0
         Dim nBitMax As Double = 7
-        tmpPropertyItems.Add(3, New propertyItem("OffsetByte", ML_Label("frmDeviceEditor", "LABEL_C_OFFSETBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor, , , 0, &H7FFFFFFF))
-        tmpPropertyItems.Add(4, New propertyItem("OffsetBit", ML_Label("frmDeviceEditor", "LABEL_C_OFFSETBIT", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor, , , 0, &H7FFFFFFF))
+        tmpPropertyItems.Add(3, New propertyItem("OffsetByte", GetLangItem("frmDeviceEditor", "LABEL_C_OFFSETBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor, , , 0, &H7FFFFFFF))
+        tmpPropertyItems.Add(4, New propertyItem("OffsetBit", GetLangItem("frmDeviceEditor", "LABEL_C_OFFSETBIT", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor, , , 0, &H7FFFFFFF))
         Dim nByteMin As Double = 0
         Dim nByteMax As Double = 32767
-        tmpPropertyItems.Add(5, New propertyItem("NByte", ML_Label("frmDeviceEditor", "LABEL_C_NBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor, , , nByteMin, nByteMax))
-        tmpPropertyItems.Add(6, New propertyItem("NBit", ML_Label("frmDeviceEditor", "LABEL_C_NBIT", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor, , , nBitMin, nBitMax))
+        tmpPropertyItems.Add(5, New propertyItem("NByte", GetLangItem("frmDeviceEditor", "LABEL_C_NBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor, , , nByteMin, nByteMax))
+        tmpPropertyItems.Add(6, New propertyItem("NBit", GetLangItem("frmDeviceEditor", "LABEL_C_NBIT", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor, , , nBitMin, nBitMax))
 
-        tmpPropertyItems.Add(7, New propertyItem("UseMaxSize", ML_Label("frmDeviceEditor", "LABEL_X_USEMAXSIZE", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, Nothing, Nothing, False, enableASAP2))
-        tmpPropertyItems.Add(8, New propertyItem("Signed", ML_Label("frmDeviceEditor", "LABEL_CH_SIGNED", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, Nothing, Nothing, Not enableASAP2, True))
-        tmpPropertyItems.Add(9, New propertyItem("Float", ML_Label("frmDeviceEditor", "LABEL_CH_FLOAT", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, Nothing, Nothing, False, enableASAP2))
+        tmpPropertyItems.Add(7, New propertyItem("UseMaxSize", GetLangItem("frmDeviceEditor", "LABEL_X_USEMAXSIZE", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, Nothing, Nothing, False, enableASAP2))
+        tmpPropertyItems.Add(8, New propertyItem("Signed", GetLangItem("frmDeviceEditor", "LABEL_CH_SIGNED", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, Nothing, Nothing, Not enableASAP2, True))
+        tmpPropertyItems.Add(9, New propertyItem("Float", GetLangItem("frmDeviceEditor", "LABEL_CH_FLOAT", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, Nothing, Nothing, False, enableASAP2))
 
-        tmpPropertyGroups.Add(0, New propertyGroup(ML_Label("frmDeviceEditor", "LABEL_CH_MAINPROPERTYGROUP", Nothing), tmpPropertyItems, True, True))
+        tmpPropertyGroups.Add(0, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_MAINPROPERTYGROUP", Nothing), tmpPropertyItems, True, True))
 
         '-------- tab nomi
         tmpPropertyItems = New Dictionary(Of Integer, propertyItem)
 
-        tmpPropertyItems.Add(15, New propertyItem("VarNameL" & Trim(Str(Last_Used_Language)), ML_Label("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True))
-        tmpPropertyItems.Add(16, New propertyItem("DescL" & Trim(Str(Last_Used_Language)), ML_Label("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True))
+        tmpPropertyItems.Add(15, New propertyItem("VarNameL" & Trim(Str(Last_Used_Language)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True))
+        tmpPropertyItems.Add(16, New propertyItem("DescL" & Trim(Str(Last_Used_Language)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True))
         '-----------ASAP3 tab 
-        tmpPropertyItems.Add(17, New propertyItem("ASAPName", ML_Label("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, "", Nothing, ENABLEASAP3, ENABLEASAP3, Nothing, Nothing))
-        tmpPropertyItems.Add(18, New propertyItem("ASAP3UsesELFAddress", ML_Label("frmDeviceEditor", "LABEL_C_ASAP3USESELFADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, Nothing, Nothing, ENABLEASAP3, ENABLEASAP3))
-        tmpPropertyGroups.Add(1, New propertyGroup(ML_Label("frmDeviceEditor", "LABEL_CH_NAMESPROPERTYGROUP", Nothing), tmpPropertyItems, True, True))
+        tmpPropertyItems.Add(17, New propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, "", Nothing, ENABLEASAP3, ENABLEASAP3, Nothing, Nothing))
+        tmpPropertyItems.Add(18, New propertyItem("ASAP3UsesELFAddress", GetLangItem("frmDeviceEditor", "LABEL_C_ASAP3USESELFADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, Nothing, Nothing, ENABLEASAP3, ENABLEASAP3))
+        tmpPropertyGroups.Add(1, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NAMESPROPERTYGROUP", Nothing), tmpPropertyItems, True, True))
 
         '-------------- tab ui
         tmpPropertyItems = New Dictionary(Of Integer, propertyItem)
 
-        tmpPropertyItems.Add(33, New propertyItem("Var_Format", ML_Label("frmDeviceEditor", "TXT24", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True))
-        tmpPropertyItems.Add(34, New propertyItem("Var_Unit", ML_Label("frmDeviceEditor", "TXT25", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True))
+        tmpPropertyItems.Add(33, New propertyItem("Var_Format", GetLangItem("frmDeviceEditor", "TXT24", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True))
+        tmpPropertyItems.Add(34, New propertyItem("Var_Unit", GetLangItem("frmDeviceEditor", "TXT25", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True))
 
 
-        tmpPropertyGroups.Add(3, New propertyGroup(ML_Label("frmDeviceEditor", "LABEL_CH_UIPROPERTYGROUP", Nothing), tmpPropertyItems, True, True))
+        tmpPropertyGroups.Add(3, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_UIPROPERTYGROUP", Nothing), tmpPropertyItems, True, True))
 
 
         '-------------- tab Engineering
@@ -117,37 +117,37 @@ Partial Class Values_Control
         customScalingOrFormula.Name = "Var_ScalingID"
         customScalingOrFormula.ScalingFormula_Name.Font = New Font(customScalingOrFormula.ScalingFormula_Name.Font.FontFamily, customScalingOrFormula.ScalingFormula_Name.Font.Size * ValuesBar.FontScale)
         customScalingOrFormula.ScalingFormula_Name.Text = ScalingName
-        GetToolTip.SetToolTip(customScalingOrFormula.EditScalingOrFormula, ML_Label("frmDeviceEditor", "BUTTON_COMMON_GO_TO_SCALING_FORMULA", Nothing))
-        GetToolTip.SetToolTip(customScalingOrFormula.SelectScaling, ML_Label("frmDeviceEditor", "BUTTON_COMMON_SCALING_LIST", Nothing))
-        GetToolTip.SetToolTip(customScalingOrFormula.SelectFormula, ML_Label("frmDeviceEditor", "BUTTON_COMMON_FORMULA_LIST", Nothing))
+        GetToolTip.SetToolTip(customScalingOrFormula.EditScalingOrFormula, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_GO_TO_SCALING_FORMULA", Nothing))
+        GetToolTip.SetToolTip(customScalingOrFormula.SelectScaling, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_SCALING_LIST", Nothing))
+        GetToolTip.SetToolTip(customScalingOrFormula.SelectFormula, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_FORMULA_LIST", Nothing))
 
-        tmpPropertyItems.Add(20, New propertyItem("Var_ScalingOrFormulaID", ML_Label("frmDeviceEditor", "LABEL_CH_SCALINGID", Nothing), PROPERTYCONTROL_ITEMTYPE.CustomControl, customScalingOrFormula, Nothing, Nothing, True, True))
+        tmpPropertyItems.Add(20, New propertyItem("Var_ScalingOrFormulaID", GetLangItem("frmDeviceEditor", "LABEL_CH_SCALINGID", Nothing), PROPERTYCONTROL_ITEMTYPE.CustomControl, customScalingOrFormula, Nothing, Nothing, True, True))
 
-        tmpPropertyItems.Add(21, New propertyItem("Var_Min", ML_Label("frmDeviceEditor", "LABEL_CH_MINVAL", Nothing), PROPERTYCONTROL_ITEMTYPE.nCheckBox, Nothing, Nothing, Nothing, False, True, ValuesBar.EnabledControlForeColor))
-        tmpPropertyItems.Add(22, New propertyItem("Var_MinEdit", ML_Label("frmDeviceEditor", "LABEL_CH_MINCUST", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True))
-        tmpPropertyItems.Add(25, New propertyItem("Var_MaxEdit", ML_Label("frmDeviceEditor", "LABEL_CH_MAXCUST", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True))
-        tmpPropertyItems.Add(26, New propertyItem("Var_Max", ML_Label("frmDeviceEditor", "LABEL_CH_MAXVAL", Nothing), PROPERTYCONTROL_ITEMTYPE.nCheckBox, Nothing, Nothing, Nothing, False, True, ValuesBar.EnabledControlForeColor))
+        tmpPropertyItems.Add(21, New propertyItem("Var_Min", GetLangItem("frmDeviceEditor", "LABEL_CH_MINVAL", Nothing), PROPERTYCONTROL_ITEMTYPE.nCheckBox, Nothing, Nothing, Nothing, False, True, ValuesBar.EnabledControlForeColor))
+        tmpPropertyItems.Add(22, New propertyItem("Var_MinEdit", GetLangItem("frmDeviceEditor", "LABEL_CH_MINCUST", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True))
+        tmpPropertyItems.Add(25, New propertyItem("Var_MaxEdit", GetLangItem("frmDeviceEditor", "LABEL_CH_MAXCUST", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True))
+        tmpPropertyItems.Add(26, New propertyItem("Var_Max", GetLangItem("frmDeviceEditor", "LABEL_CH_MAXVAL", Nothing), PROPERTYCONTROL_ITEMTYPE.nCheckBox, Nothing, Nothing, Nothing, False, True, ValuesBar.EnabledControlForeColor))
 
-        tmpPropertyGroups.Add(2, New propertyGroup(ML_Label("frmDeviceEditor", "LABEL_CH_ENGPROPERTYGROUP", Nothing), tmpPropertyItems, True, True))
+        tmpPropertyGroups.Add(2, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_ENGPROPERTYGROUP", Nothing), tmpPropertyItems, True, True))
         '------------------ tab eventi
         tmpPropertyItems = New Dictionary(Of Integer, propertyItem)
 
 
-        tmpPropertyItems.Add(60, New propertyItem("Exportable", ML_Label("frmDeviceEditor", "LABEL_C_EXPORTTOASAP2", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, Nothing, Nothing, True, enableASAP2 And ASAP2_version_5))
-        tmpPropertyItems.Add(61, New propertyItem("Open", ML_Label("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, Nothing, Nothing, True, True, , , , , , ML_Label("ToolTip", "OPENVARIABLE", Nothing)))
+        tmpPropertyItems.Add(60, New propertyItem("Exportable", GetLangItem("frmDeviceEditor", "LABEL_C_EXPORTTOASAP2", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, Nothing, Nothing, True, enableASAP2 And ASAP2_version_5))
+        tmpPropertyItems.Add(61, New propertyItem("Open", GetLangItem("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, Nothing, Nothing, True, True, , , , , , GetLangItem("ToolTip", "OPENVARIABLE", Nothing)))
 
 
-        tmpPropertyGroups.Add(6, New propertyGroup(ML_Label("frmDeviceEditor", "LABEL_CH_EVPROPERTYGROUP", Nothing), tmpPropertyItems, True, True))
+        tmpPropertyGroups.Add(6, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_EVPROPERTYGROUP", Nothing), tmpPropertyItems, True, True))
         '----------------------tab note
         tmpPropertyItems = New Dictionary(Of Integer, propertyItem)
 
         Dim tmpMultilineTextBox = New MultiLineTextBox(SHORT_PRE_VALUES_TABNAME)
         tmpMultilineTextBox.Name = "Notes"
         tmpMultilineTextBox.Font = New Font(tmpMultilineTextBox.Font.FontFamily, tmpMultilineTextBox.Font.Size * ValuesBar.FontScale)
-        tmpPropertyItems.Add(70, New propertyItem("Notes", ML_Label("frmDeviceEditor", "LABEL_C_NOTES", Nothing),
+        tmpPropertyItems.Add(70, New propertyItem("Notes", GetLangItem("frmDeviceEditor", "LABEL_C_NOTES", Nothing),
                     PROPERTYCONTROL_ITEMTYPE.CustomControl, tmpMultilineTextBox, Nothing, Nothing, True, True, Nothing, Nothing, tmpMultilineTextBox.Font.Size * 10))
 
-        tmpPropertyGroups.Add(7, New propertyGroup(ML_Label("frmDeviceEditor", "LABEL_CH_NOTESGROUP", Nothing), tmpPropertyItems, True, True))
+        tmpPropertyGroups.Add(7, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NOTESGROUP", Nothing), tmpPropertyItems, True, True))
         ValuesBar.AddGroups(tmpPropertyGroups)
 
         AddHandler ValuesBar.SomethingHasHappened, AddressOf ASAPBar_SomethingHasHappened

@@ -32,7 +32,7 @@ Partial Public Class Values_Control
                                 ' NByte) and is restored with the returned value after the loading
                                 ' calls. While flag_dataSetChanging is set, a new call exits at
                                 ' the first check.
-                                Dim temp1 As Boolean = Form1.SetFlagDataSetChanging(True)
+                                Dim temp1 As Boolean = frmDeviceEditor.SetFlagDataSetChanging(True)
 
                                 If Not MainSplitContainer.Visible Then MainSplitContainer.Visible = True
 
@@ -91,7 +91,7 @@ Partial Public Class Values_Control
                                         Dim notUsed As String() = {}
                                         ' Type 50 replaces the item 30 tooltip with the name and
                                         ' date convention text.
-                                        ValuesBar.ChangeItem(30, , , , , , , , , , TraduciTesto("ToolTip", "NAMEANDDATEFIELD_CONVENTION", notUsed))
+                                        ValuesBar.ChangeItem(30, , , , , , , , , , GetLangItem("ToolTip", "NAMEANDDATEFIELD_CONVENTION", notUsed))
                                         Values_GroupsLayOut.Visible = False
                                         GruppiPanel.BackgroundImage = My.Resources.unavailable_icon20x20
                                         GroupBoxGruppi.Enabled = False
@@ -163,8 +163,8 @@ Partial Public Class Values_Control
                                                 If CInt(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("NByte")) <> 0 Or CInt(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("NByteSingleValue")) <> 0 Then
                                                     CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("NByte") = 0
                                                     CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("NByteSingleValue") = 0
-                                                    Form1.SetFlagDataSetChanged(True)
-                                                    Form1.CambiaNbyteDaEditoreEsterno()
+                                                    frmDeviceEditor.SetFlagDataSetChanged(True)
+                                                    frmDeviceEditor.CambiaNbyteDaEditoreEsterno()
                                                 End If
 
                                                 ValuesBar.ChangeItem(6, , , , , True)
@@ -211,7 +211,7 @@ Partial Public Class Values_Control
                                 LoadingCore_SetFondoAzzurro("CalibrationValues", Values_Navigator, Nothing, "Var_")
 
 
-                                Form1.SetFlagDataSetChanging(temp1)
+                                frmDeviceEditor.SetFlagDataSetChanging(temp1)
 
                                 ' This runs after the changing flag is restored.
                                 VerificaIndirizzoESizePerDatabaseNonELF(CType(Values_Navigator.BindingSource.Current, DataRowView).Row)
@@ -284,7 +284,7 @@ Partial Public Class Values_Control
     End Sub
 
     Private Sub Values_Control_Load(ByVal e As Object, ByVal m As System.EventArgs)
-        cerca.ToolTipText = TraduciTesto("frmDeviceEditor", "TXT35", Nothing)
+        cerca.ToolTipText = GetLangItem("frmDeviceEditor", "TXT35", Nothing)
         frmBackTo_BlindUp_Load = False
 
         InizializzaEditor()

@@ -128,10 +128,10 @@ Partial Public Class Values_Control
             AbilitaDisabilita_Elementi_DaFiltroRecord()
             ' Validation and CompleteWithDevice appear only in ELF-only mode with validation
             ' available. Add is hidden in ELF-only mode.
-            Form1.Values_Pulsante_validazione.Visible = OnlyELFSections And ValidazioneDisponibile
-            Form1.Values_Pulsante_Aggiungi.Visible = Not OnlyELFSections
-            Form1.Values_Pulsante_CompleteWithDevice.Visible = OnlyELFSections And ValidazioneDisponibile
-            Form1.Values_pulsante_Esporta.Visible = VerificaSePresenzaAlmenoUnParametroConComportamentoEsportaInFile()
+            frmDeviceEditor.Values_Pulsante_validazione.Visible = OnlyELFSections And ValidazioneDisponibile
+            frmDeviceEditor.Values_Pulsante_Aggiungi.Visible = Not OnlyELFSections
+            frmDeviceEditor.Values_Pulsante_CompleteWithDevice.Visible = OnlyELFSections And ValidazioneDisponibile
+            frmDeviceEditor.Values_pulsante_Esporta.Visible = VerificaSePresenzaAlmenoUnParametroConComportamentoEsportaInFile()
             FiltroCalibrationValuesGroup(VALUES_AvailableGroups)
             VariablesGrid_checkEnabledColumnValue(VALUES_ALL, Me)
             ' Reloads the record after the group filter and enabled column are applied.
@@ -149,7 +149,7 @@ Partial Public Class Values_Control
         ' was.
         If StavamoLavorando Then
             If Not CurrentRecordUsesFormula() Then
-                FormPrincipale.MainTabs.SelectedTab = FormPrincipale.MainTabs.TabPages("TabPageScalings")
+                frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageScalings")
                 For i As Integer = 0 To WindowForScalings.ScalingsNavigator.BindingSource.Count - 1
                     Dim Riga As DataRow = DirectCast(WindowForScalings.ScalingsNavigator.BindingSource.List.Item(i), DataRowView).Row
                     If CStr(Riga.Item("ID")) = ScalingIDFromRow(Riga, "Var_") Then
@@ -158,7 +158,7 @@ Partial Public Class Values_Control
                     End If
                 Next
             Else
-                FormPrincipale.TabCalibrationsObjects.SelectedTab = FormPrincipale.TabCalibrationsObjects.TabPages("TabPageCalibrationFormulas")
+                frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationFormulas")
                 For i As Integer = 0 To WindowForCalibrationFormulas.Formulas_Navigator.BindingSource.Count - 1
                     Dim Riga As DataRow = DirectCast(WindowForCalibrationFormulas.Formulas_Navigator.BindingSource.List.Item(i), DataRowView).Row
                     If CStr(Riga.Item("ID")) = FormulaIDFromRow(Riga, "Var_") Then
@@ -187,7 +187,7 @@ Partial Public Class Values_Control
                                                     {VALUES_ALL.Columns.Item(MOUSECLICKEDCOL_Index).HeaderText})
                     If risp = MsgBoxResult.No Then Exit Sub
                     ' The main form stays disabled while the table is empty and being refilled.
-                    FormPrincipale.Enabled = False
+                    frmDeviceEditor.Enabled = False
                     ' Sorts the underlying table, not just the grid view. The rows are cleared and
                     ' re-added in ascending OffsetByte order, so the new order persists.
                     Dim ORDERED_DATATABLE As DataTable = QEX.Tables("CalibrationValues").Copy
@@ -201,7 +201,7 @@ Partial Public Class Values_Control
                     QEX.Tables("CalibrationValues").AcceptChanges()
                     VisualizzaNPartNumerToolstrip()
                     RinominaFigliICalIndexCalibrationValuesTabPages()
-                    FormPrincipale.Enabled = True
+                    frmDeviceEditor.Enabled = True
                     CambiaRecordSecco()
                 End If
             End If
@@ -333,7 +333,7 @@ Partial Public Class Values_Control
                     ColorZeroAndScaledValuesDataGridView(VALUES_ALL)
                     ' The record is reloaded only if some row has the current CalibrationTypeID.
                     If QEX.Tables("CalibrationValues").Select("CalibrationTypeID = '" & IDCalibrationTypeID & "'").Length > 0 Then
-                        Form1.CambiaRecordSecco()
+                        frmDeviceEditor.CambiaRecordSecco()
                     End If
                 End If
             End If

@@ -36,31 +36,31 @@ Public Class VirtualChannelsControl
         EvneZa.Carico_lingua_form(LINGUA_PUBLIC_DLL, ID_LINGUA_IN_USO, Me, "frmDeviceEditor", True)
 
         ' Navigator tool tips.
-        Me.VirtualChannelsNavigator_DeleteItem.ToolTipText = MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "BUTTON_COMMON_DELETE", Nothing)
-        Me.VirtualChannelsNavigator_AddNewItem.ToolTipText = MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "BUTTON_CHANNEL_APPEND", Nothing)
-        Me.VirtualChannelsNavigator_CompleteWithDevice.ToolTipText = MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "BUTTON_COMMON_ADD_FROM_ANOTHER_DEVICE", Nothing)
-        cerca.ToolTipText = MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "TXT35", Nothing)
+        Me.VirtualChannelsNavigator_DeleteItem.ToolTipText = GetLangItem("frmDeviceEditor", "BUTTON_COMMON_DELETE", Nothing)
+        Me.VirtualChannelsNavigator_AddNewItem.ToolTipText = GetLangItem("frmDeviceEditor", "BUTTON_CHANNEL_APPEND", Nothing)
+        Me.VirtualChannelsNavigator_CompleteWithDevice.ToolTipText = GetLangItem("frmDeviceEditor", "BUTTON_COMMON_ADD_FROM_ANOTHER_DEVICE", Nothing)
+        cerca.ToolTipText = GetLangItem("frmDeviceEditor", "TXT35", Nothing)
 
         ' Initialize the layout of the properties control.
-        Me.VirtualChannelsBar.Init(MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "LABEL_CH_PROPERTYMAINBAND", Nothing), 1.0F, LINGUA_EXPLORERBAR_DLL)
+        Me.VirtualChannelsBar.Init(GetLangItem("frmDeviceEditor", "LABEL_CH_PROPERTYMAINBAND", Nothing), 1.0F, LINGUA_EXPLORERBAR_DLL)
 
         ' Add the property groups and items to the properties control.
         Dim MainPropertyGroupsDictionary As New Dictionary(Of Integer, ValnoTix.Types.propertyGroup)
 
         Dim GeneralPropertyItemsDictionary As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
-        GeneralPropertyItemsDictionary.Add(80, New ValnoTix.Types.propertyItem("ID", MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "LABEL_CH_ID", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        GeneralPropertyItemsDictionary.Add(81, New ValnoTix.Types.propertyItem("Formula", MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "LABEL_CH_FORMULA", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        GeneralPropertyItemsDictionary.Add(80, New ValnoTix.Types.propertyItem("ID", GetLangItem("frmDeviceEditor", "LABEL_CH_ID", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        GeneralPropertyItemsDictionary.Add(81, New ValnoTix.Types.propertyItem("Formula", GetLangItem("frmDeviceEditor", "LABEL_CH_FORMULA", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
 
-        MainPropertyGroupsDictionary.Add(0, New ValnoTix.Types.propertyGroup(MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "LABEL_CH_MAINPROPERTYGROUP", Nothing), GeneralPropertyItemsDictionary, True, True))
+        MainPropertyGroupsDictionary.Add(0, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_MAINPROPERTYGROUP", Nothing), GeneralPropertyItemsDictionary, True, True))
 
         Dim NamesPropertyItemsDictionary As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
         ' The localized name and description items are bound to the columns of the current field
         ' language, the same suffix the search builds.
-        NamesPropertyItemsDictionary.Add(15, New ValnoTix.Types.propertyItem("VarNameL" & Trim(Str(INDICE_LINGUA_CAMPI)), MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        NamesPropertyItemsDictionary.Add(16, New ValnoTix.Types.propertyItem("DescL" & Trim(Str(INDICE_LINGUA_CAMPI)), MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        NamesPropertyItemsDictionary.Add(17, New ValnoTix.Types.propertyItem("ASAPName", MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, MY_ENABLE_ASAP3, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        NamesPropertyItemsDictionary.Add(15, New ValnoTix.Types.propertyItem("VarNameL" & Trim(Str(INDICE_LINGUA_CAMPI)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        NamesPropertyItemsDictionary.Add(16, New ValnoTix.Types.propertyItem("DescL" & Trim(Str(INDICE_LINGUA_CAMPI)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        NamesPropertyItemsDictionary.Add(17, New ValnoTix.Types.propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, MY_ENABLE_ASAP3, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
 
-        MainPropertyGroupsDictionary.Add(1, New ValnoTix.Types.propertyGroup(MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "LABEL_CH_NAMESPROPERTYGROUP", Nothing), NamesPropertyItemsDictionary, True, True))
+        MainPropertyGroupsDictionary.Add(1, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NAMESPROPERTYGROUP", Nothing), NamesPropertyItemsDictionary, True, True))
 
         Dim EngineeringPropertyItemsDictionary As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
 
@@ -75,30 +75,30 @@ Public Class VirtualChannelsControl
         c2.SelectScaling.Visible = True
         c2.EditScalingOrFormula.Visible = True
 
-        ToolTip1.SetToolTip(c2.EditScalingOrFormula, MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "BUTTON_COMMON_GO_TO_SCALING_FORMULA", Nothing))
-        ToolTip1.SetToolTip(c2.SelectScaling, MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "BUTTON_COMMON_SCALING_LIST", Nothing))
-        EngineeringPropertyItemsDictionary.Add(20, New ValnoTix.Types.propertyItem("VirtualChannel_ScalingID", MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "LABEL_CH_SCALINGID", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_MultiLineTextBox, c2, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        EngineeringPropertyItemsDictionary.Add(22, New ValnoTix.Types.propertyItem("MinGraph", MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "LABEL_CH_MINCUST", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        EngineeringPropertyItemsDictionary.Add(25, New ValnoTix.Types.propertyItem("MaxGraph", MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "LABEL_CH_MAXCUST", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        ToolTip1.SetToolTip(c2.EditScalingOrFormula, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_GO_TO_SCALING_FORMULA", Nothing))
+        ToolTip1.SetToolTip(c2.SelectScaling, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_SCALING_LIST", Nothing))
+        EngineeringPropertyItemsDictionary.Add(20, New ValnoTix.Types.propertyItem("VirtualChannel_ScalingID", GetLangItem("frmDeviceEditor", "LABEL_CH_SCALINGID", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_MultiLineTextBox, c2, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        EngineeringPropertyItemsDictionary.Add(22, New ValnoTix.Types.propertyItem("MinGraph", GetLangItem("frmDeviceEditor", "LABEL_CH_MINCUST", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        EngineeringPropertyItemsDictionary.Add(25, New ValnoTix.Types.propertyItem("MaxGraph", GetLangItem("frmDeviceEditor", "LABEL_CH_MAXCUST", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
 
-        MainPropertyGroupsDictionary.Add(2, New ValnoTix.Types.propertyGroup(MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "LABEL_CH_ENGPROPERTYGROUP", Nothing), EngineeringPropertyItemsDictionary, True, True))
+        MainPropertyGroupsDictionary.Add(2, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_ENGPROPERTYGROUP", Nothing), EngineeringPropertyItemsDictionary, True, True))
 
         Dim UIPropertyItemsDictionary As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
-        UIPropertyItemsDictionary.Add(33, New ValnoTix.Types.propertyItem("Format", MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "TXT24", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        UIPropertyItemsDictionary.Add(34, New ValnoTix.Types.propertyItem("Unit", MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "TXT25", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        UIPropertyItemsDictionary.Add(33, New ValnoTix.Types.propertyItem("Format", GetLangItem("frmDeviceEditor", "TXT24", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        UIPropertyItemsDictionary.Add(34, New ValnoTix.Types.propertyItem("Unit", GetLangItem("frmDeviceEditor", "TXT25", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
 
-        MainPropertyGroupsDictionary.Add(3, New ValnoTix.Types.propertyGroup(MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "LABEL_CH_UIPROPERTYGROUP", Nothing), UIPropertyItemsDictionary, True, True))
+        MainPropertyGroupsDictionary.Add(3, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_UIPROPERTYGROUP", Nothing), UIPropertyItemsDictionary, True, True))
 
         Dim OnlinePropertyItemsDictionary As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
-        OnlinePropertyItemsDictionary.Add(52, New ValnoTix.Types.propertyItem("", MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "TXT18", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelValue, Nothing, "", Nothing, False, True, System.Drawing.Color.White, System.Drawing.Color.FromArgb(0, 128, 128), -1, Double.NaN, Double.NaN, "", False))
-        OnlinePropertyItemsDictionary.Add(53, New ValnoTix.Types.propertyItem("", "", ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_ButtonControl, Nothing, MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "CMD15", Nothing), Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        OnlinePropertyItemsDictionary.Add(52, New ValnoTix.Types.propertyItem("", GetLangItem("frmDeviceEditor", "TXT18", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelValue, Nothing, "", Nothing, False, True, System.Drawing.Color.White, System.Drawing.Color.FromArgb(0, 128, 128), -1, Double.NaN, Double.NaN, "", False))
+        OnlinePropertyItemsDictionary.Add(53, New ValnoTix.Types.propertyItem("", "", ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_ButtonControl, Nothing, GetLangItem("frmDeviceEditor", "CMD15", Nothing), Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
 
-        MainPropertyGroupsDictionary.Add(5, New ValnoTix.Types.propertyGroup(MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "LABEL_CH_ONLINEPROPERTYGROUP", Nothing), OnlinePropertyItemsDictionary, True, True))
+        MainPropertyGroupsDictionary.Add(5, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_ONLINEPROPERTYGROUP", Nothing), OnlinePropertyItemsDictionary, True, True))
 
         Dim EventsPropertyItemsDictionary As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
-        EventsPropertyItemsDictionary.Add(61, New ValnoTix.Types.propertyItem("Open", MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_CheckBox, Nothing, False, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, MY_COMMON_GETTEXT_FUNCTION("ToolTip", "OPENVARIABLE", Nothing), False))
+        EventsPropertyItemsDictionary.Add(61, New ValnoTix.Types.propertyItem("Open", GetLangItem("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_CheckBox, Nothing, False, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, GetLangItem("ToolTip", "OPENVARIABLE", Nothing), False))
 
-        MainPropertyGroupsDictionary.Add(6, New ValnoTix.Types.propertyGroup(MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "LABEL_CH_EVPROPERTYGROUP", Nothing), EventsPropertyItemsDictionary, True, True))
+        MainPropertyGroupsDictionary.Add(6, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_EVPROPERTYGROUP", Nothing), EventsPropertyItemsDictionary, True, True))
 
         Dim NotesPropertyItemsDictionary As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
         'create multiline textbox
@@ -106,9 +106,9 @@ Public Class VirtualChannelsControl
         t2.Name = "Notes"
         t2.Font = New System.Drawing.Font(t2.Font.FontFamily, t2.Font.Size * VirtualChannelsBar.FontScale)
         ' The notes height follows the scaled font. For example, a 9pt font gives 90.
-        NotesPropertyItemsDictionary.Add(70, New ValnoTix.Types.propertyItem("Notes", MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "LABEL_C_NOTES", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_MultiLineTextBox, t2, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, CInt(t2.Font.Size * 10), Double.NaN, Double.NaN, "", False))
+        NotesPropertyItemsDictionary.Add(70, New ValnoTix.Types.propertyItem("Notes", GetLangItem("frmDeviceEditor", "LABEL_C_NOTES", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_MultiLineTextBox, t2, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, CInt(t2.Font.Size * 10), Double.NaN, Double.NaN, "", False))
 
-        MainPropertyGroupsDictionary.Add(7, New ValnoTix.Types.propertyGroup(MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "LABEL_CH_NOTESGROUP", Nothing), NotesPropertyItemsDictionary, True, True))
+        MainPropertyGroupsDictionary.Add(7, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NOTESGROUP", Nothing), NotesPropertyItemsDictionary, True, True))
 
         ' The groups are added before the handler below is attached, so building the bar raises
         ' nothing here.
@@ -188,7 +188,7 @@ Public Class VirtualChannelsControl
                             Select Case ItemProperty.Name
                                 Case "Notes"
                                     Dim VALORE As String = CStr(EventItemProperty)
-                                    OBJECT_SetField(DEVICE_DATA.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE), ItemProperty.Name, VALORE, True, colore, trovato_errore_vasco, False, False)
+                                    OBJECT_SetField(DeviceDataSet.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE), ItemProperty.Name, VALORE, True, colore, trovato_errore_vasco, False, False)
 
                                 Case "VirtualChannel_ScalingID"
 
@@ -203,9 +203,9 @@ Public Class VirtualChannelsControl
                                         If EventItemProperty_EventCaller = "Click" Then
                                             ' The current scaling ID is passed in, may be replaced
                                             ' by the lookup, and is then written back to the row.
-                                            Dim codiceScalatura As String = StringModule.StringaNonNull(DEVICE_DATA.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE), "VirtualChannel_ScalingID")
+                                            Dim codiceScalatura As String = StringModule.StringaNonNull(DeviceDataSet.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE), "VirtualChannel_ScalingID")
                                             Search_Scaling_Code(codiceScalatura)
-                                            OBJECT_SetField(DEVICE_DATA.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE), ItemProperty.Name, codiceScalatura, True, colore, trovato_errore_vasco, False, False)
+                                            OBJECT_SetField(DeviceDataSet.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE), ItemProperty.Name, codiceScalatura, True, colore, trovato_errore_vasco, False, False)
                                         End If
                                     End If
 
@@ -233,7 +233,7 @@ Public Class VirtualChannelsControl
                             ' The bar shows the new text only when OBJECT_SetField accepts the
                             ' value. Graph limits are reformatted first with
                             ' NUM_to_STRINGA_decimali_significativi using 10 and ".".
-                            If OBJECT_SetField(DEVICE_DATA.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE), ItemProperty.Name, VALORE, True, colore, trovato_errore_vasco, False, False) = True Then
+                            If OBJECT_SetField(DeviceDataSet.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE), ItemProperty.Name, VALORE, True, colore, trovato_errore_vasco, False, False) = True Then
 
                                 Select Case ItemProperty.Name
 
@@ -255,11 +255,11 @@ Public Class VirtualChannelsControl
 
                             ' The row is written only when the checkbox value really differs from
                             ' the stored one.
-                            If Convert.ToBoolean(DEVICE_DATA.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE)(ItemProperty.Name)) = VALORE Then
+                            If Convert.ToBoolean(DeviceDataSet.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE)(ItemProperty.Name)) = VALORE Then
                             Else
                                 Select_and_Scroll_first_Row(VIRTUALCHANNELS_ALL)
 
-                                DEVICE_DATA.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE)(ItemProperty.Name) = VALORE
+                                DeviceDataSet.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE)(ItemProperty.Name) = VALORE
                                 ImpostaSuModificatoImpostazioniLinguaDatiCorrenti(True)
                                 DIM_REALE_TABELLEBase()
                                 Carica_RIGHE_DATAGRAND_ORDINABILE(VIRTUALCHANNELS_ALL)
@@ -273,8 +273,8 @@ Public Class VirtualChannelsControl
                     ' succeeds.
                     If ApertaQualcheFinestra = False Then
                         If INDICE_RECORD_CORRENTE > -1 Then
-                            Call_LeggiPropertyInDeviceEditorCSectionGridView(MODALITA_ESPERTO, DEVICE_DATA.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE), OK_leggiCONTROLLO)
-                            CONTROLLA_READ_X1_e_CTRLS_from_Obj(MODALITA_ESPERTO, DEVICE_DATA.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE), DEVICE_DATA, OK_leggiCONTROLLO)
+                            Call_LeggiPropertyInDeviceEditorCSectionGridView(MODALITA_ESPERTO, DeviceDataSet.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE), OK_leggiCONTROLLO)
+                            CONTROLLA_READ_X1_e_CTRLS_from_Obj(MODALITA_ESPERTO, DeviceDataSet.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE), DeviceDataSet, OK_leggiCONTROLLO)
 
                             If OK_leggiCONTROLLO Then
 
@@ -329,7 +329,7 @@ Public Class VirtualChannelsControl
 
             For I As Integer = 0 To WHICH_SHEET().ScalingsNavigator.BindingSource.Count - 1
                 Dim RiferimentoRecordBase_ As System.Data.DataRow = CType(WHICH_SHEET().ScalingsNavigator.BindingSource.List(I), System.Data.DataRowView).Row
-                If CStr(RiferimentoRecordBase_("ID")) = LEGGI_CAMPO_STRINGA(DEVICE_DATA.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0), "VirtualChannel_ScalingID") Then
+                If CStr(RiferimentoRecordBase_("ID")) = LEGGI_CAMPO_STRINGA(DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0), "VirtualChannel_ScalingID") Then
                     WHICH_SHEET().ScalingsNavigator.BindingSource.Position = I
                     Exit For
                 End If
@@ -356,17 +356,17 @@ Public Class VirtualChannelsControl
         seleziona_dimensioni_datagrand_3colonne_sinistra()
         ' The remembered index is clamped: -1 with rows becomes 0, an index past the end becomes
         ' the last row, and an empty table leaves no current record.
-        If INDICE_RECORD_CHE_SICURAMENTE_C_È_ < DEVICE_DATA.Tables("VirtualChannels").Rows.Count Then
-            If INDICE_RECORD_CHE_SICURAMENTE_C_È_ = -1 And DEVICE_DATA.Tables("VirtualChannels").Rows.Count > 0 Then
+        If INDICE_RECORD_CHE_SICURAMENTE_C_È_ < DeviceDataSet.Tables("VirtualChannels").Rows.Count Then
+            If INDICE_RECORD_CHE_SICURAMENTE_C_È_ = -1 And DeviceDataSet.Tables("VirtualChannels").Rows.Count > 0 Then
                 INDICE_RECORD_CHE_SICURAMENTE_C_È_ = 0
             End If
 
             Record_Corrente(INDICE_RECORD_CHE_SICURAMENTE_C_È_, False)
         Else
 
-            If DEVICE_DATA.Tables("VirtualChannels").Rows.Count > 0 Then
+            If DeviceDataSet.Tables("VirtualChannels").Rows.Count > 0 Then
 
-                Record_Corrente(DEVICE_DATA.Tables("VirtualChannels").Rows.Count - 1, False)
+                Record_Corrente(DeviceDataSet.Tables("VirtualChannels").Rows.Count - 1, False)
             Else
                 IndiceRecordCanaleVirtualeCorrenteBase0 = -1
             End If
@@ -432,20 +432,20 @@ Public Class VirtualChannelsControl
                 ' The loop counter is the public current-record field itself, so it holds scan
                 ' positions until it is restored after the wrapped pass. Nothing between here and
                 ' that restore may read it as the current record.
-                For IndiceRecordCanaleVirtualeCorrenteBase0 = IndiceRecordCanaleVirtualeCorrenteBase0 + 1 To DEVICE_DATA.Tables("VirtualChannels").Rows.Count - 1
+                For IndiceRecordCanaleVirtualeCorrenteBase0 = IndiceRecordCanaleVirtualeCorrenteBase0 + 1 To DeviceDataSet.Tables("VirtualChannels").Rows.Count - 1
 
                     ' ricerca con wildcards
-                    If UCase(CStr(DEVICE_DATA.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("ID"))) Like qwer Then
+                    If UCase(CStr(DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("ID"))) Like qwer Then
                         trovato_VirtualChannel = CShort(IndiceRecordCanaleVirtualeCorrenteBase0)
                         Exit For ' trovato
                     End If
                     ' ricerca con wildcards
-                    If UCase(CStr(DEVICE_DATA.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)(IDcanale))) Like qwer Then
+                    If UCase(CStr(DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)(IDcanale))) Like qwer Then
                         trovato_VirtualChannel = CShort(IndiceRecordCanaleVirtualeCorrenteBase0)
                         Exit For ' trovato
                     End If
                     ' ricerca con wildcards
-                    If UCase(CStr(DEVICE_DATA.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)(Desccanale))) Like qwer Then
+                    If UCase(CStr(DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)(Desccanale))) Like qwer Then
                         trovato_VirtualChannel = CShort(IndiceRecordCanaleVirtualeCorrenteBase0)
                         Exit For ' trovato
                     End If
@@ -457,23 +457,23 @@ Public Class VirtualChannelsControl
                     ' including the record that was current, so a lone match on the current record
                     ' is still found. With no current record (-1), it stops at once because the
                     ' forward pass already covered every row.
-                    For IndiceRecordCanaleVirtualeCorrenteBase0 = 0 To DEVICE_DATA.Tables("VirtualChannels").Rows.Count - 1
+                    For IndiceRecordCanaleVirtualeCorrenteBase0 = 0 To DeviceDataSet.Tables("VirtualChannels").Rows.Count - 1
                         If IndiceRecordCanaleVirtualeCorrenteBase0 > temp_indice_record_corrente Then
                             Exit For
                         End If
 
                         ' ricerca con wildcards
-                        If UCase(CStr(DEVICE_DATA.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("ID"))) Like qwer Then
+                        If UCase(CStr(DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("ID"))) Like qwer Then
                             trovato_VirtualChannel = CShort(IndiceRecordCanaleVirtualeCorrenteBase0)
                             Exit For ' trovato
                         End If
                         ' ricerca con wildcards
-                        If UCase(CStr(DEVICE_DATA.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)(IDcanale))) Like qwer Then
+                        If UCase(CStr(DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)(IDcanale))) Like qwer Then
                             trovato_VirtualChannel = CShort(IndiceRecordCanaleVirtualeCorrenteBase0)
                             Exit For ' trovato
                         End If
                         ' ricerca con wildcards
-                        If UCase(CStr(DEVICE_DATA.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)(Desccanale))) Like qwer Then
+                        If UCase(CStr(DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)(Desccanale))) Like qwer Then
                             trovato_VirtualChannel = CShort(IndiceRecordCanaleVirtualeCorrenteBase0)
                             Exit For ' trovato
                         End If
@@ -522,7 +522,7 @@ Public Class VirtualChannelsControl
         If Not ApertaQualcheFinestra Then
             OnLostFocusCanDati(ctrl, IndiceRecordCanaleVirtualeCorrenteBase0, "VirtualChannels")
             If Not (IndiceRecordCanaleVirtualeCorrenteBase0 < 0) Then
-                CONTROLLA_SCALATURE_from_Obj(MODALITA_ESPERTO, DEVICE_DATA.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0), DEVICE_DATA, OK_leggiCONTROLLO)
+                CONTROLLA_SCALATURE_from_Obj(MODALITA_ESPERTO, DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0), DeviceDataSet, OK_leggiCONTROLLO)
                 If OK_leggiCONTROLLO Then Record_Corrente(IndiceRecordCanaleVirtualeCorrenteBase0, False)
             End If
         End If
@@ -538,7 +538,7 @@ Public Class VirtualChannelsControl
             If e.KeyCode = Keys.Return Then
                 OnKeyDownCanDati(ctrl, e, IndiceRecordCanaleVirtualeCorrenteBase0, "VirtualChannels")
                 If Not (IndiceRecordCanaleVirtualeCorrenteBase0 < 0) Then
-                    CONTROLLA_SCALATURE_from_Obj(MODALITA_ESPERTO, DEVICE_DATA.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0), DEVICE_DATA, OK_leggiCONTROLLO)
+                    CONTROLLA_SCALATURE_from_Obj(MODALITA_ESPERTO, DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0), DeviceDataSet, OK_leggiCONTROLLO)
                     If OK_leggiCONTROLLO Then Record_Corrente(IndiceRecordCanaleVirtualeCorrenteBase0, False)
                 End If
             End If
@@ -642,7 +642,7 @@ Public Class VirtualChannelsControl
         Dim filtered_records_a As System.Data.DataRow()
 
         Select_and_Scroll_first_Row(VIRTUALCHANNELS_ALL)
-        MAXVirtualChannel = DEVICE_DATA.Tables(padr_e).Rows.Count - 1
+        MAXVirtualChannel = DeviceDataSet.Tables(padr_e).Rows.Count - 1
         ' The main form stays disabled until the report and the count message have been shown at
         ' the end of this method.
         MAIN_FORM.Enabled = False
@@ -650,7 +650,7 @@ Public Class VirtualChannelsControl
 
             ' Each new row is added to the table at once, so a repeated ID later in the same
             ' source file finds the first copy here and is skipped.
-            filtered_records_a = DEVICE_DATA.Tables(padr_e).Select("(ID = '" & CStr(sorgrgenteVirtualChannels("ID")).Replace("'", "''") & "')")
+            filtered_records_a = DeviceDataSet.Tables(padr_e).Select("(ID = '" & CStr(sorgrgenteVirtualChannels("ID")).Replace("'", "''") & "')")
 
             RiduciRigheInBaseACase2(filtered_records_a, "ID", CStr(sorgrgenteVirtualChannels("ID")), False)
 
@@ -659,11 +659,11 @@ Public Class VirtualChannelsControl
                 Lista_namodificato_Padre.Add("")
                 Lista_namodificato_Padre.Add("Adding virtual channel " & CStr(sorgrgenteVirtualChannels("ID")) & "...")
 
-                Dim rowMobD As DataRow = DEVICE_DATA.Tables(padr_e).NewRow
+                Dim rowMobD As DataRow = DeviceDataSet.Tables(padr_e).NewRow
 
                 ' Every column first gets its default value, or "", False or 0 when there is none.
                 ' Columns that the source file lacks then do not stay DBNull.
-                For Each columnMobD As DataColumn In DEVICE_DATA.Tables(padr_e).Columns
+                For Each columnMobD As DataColumn In DeviceDataSet.Tables(padr_e).Columns
                     If columnMobD.DataType.Name.Equals("String") Then
                         If columnMobD.DefaultValue IsNot Nothing Then
                             rowMobD(columnMobD.ColumnName) = columnMobD.DefaultValue
@@ -691,7 +691,7 @@ Public Class VirtualChannelsControl
                 ' are ignored.
                 For Each columnMobD As DataColumn In ds.Tables(padr_e).Columns
 
-                    If DEVICE_DATA.Tables(padr_e).Columns.Contains(columnMobD.ColumnName) Then
+                    If DeviceDataSet.Tables(padr_e).Columns.Contains(columnMobD.ColumnName) Then
                         rowMobD(columnMobD.ColumnName) = sorgrgenteVirtualChannels(columnMobD.ColumnName)
 
                         If columnMobD.ColumnName.Contains("_ScalingID") Then
@@ -730,7 +730,7 @@ Public Class VirtualChannelsControl
                             ' When a scaling with the same ID already exists, it is kept with its
                             ' own parameters and only the report notes any difference. The first
                             ' row with that ID decides.
-                            For Each TabellaGenerica_a As DataRow In DEVICE_DATA.Tables("CalibrationScalings").Rows
+                            For Each TabellaGenerica_a As DataRow In DeviceDataSet.Tables("CalibrationScalings").Rows
                                 If CStr(TabellaGenerica_a.Item("ID")) = scalete Then
                                     scaleta_esistente = CStr(TabellaGenerica_a.Item("ID"))
                                     If CDbl(TabellaGenerica_a.Item("G1")) = T1 And CDbl(TabellaGenerica_a.Item("O1")) = O1 And CDbl(TabellaGenerica_a.Item("G2")) = T2 And CDbl(TabellaGenerica_a.Item("O2")) = O2 Then
@@ -758,7 +758,7 @@ Public Class VirtualChannelsControl
                                 ' A scaling with equal parameters but another ID only produces a
                                 ' warning in the report. The imported ID is still added as a new
                                 ' scaling.
-                                For Each TabellaGenerica_a As DataRow In DEVICE_DATA.Tables("CalibrationScalings").Rows
+                                For Each TabellaGenerica_a As DataRow In DeviceDataSet.Tables("CalibrationScalings").Rows
                                     If (CDbl(TabellaGenerica_a.Item("G1")) = T1 And
                                     CDbl(TabellaGenerica_a.Item("O1")) = O1 And
                                     CDbl(TabellaGenerica_a.Item("G2")) = T2 And
@@ -771,7 +771,7 @@ Public Class VirtualChannelsControl
                                 Next
 
                                 Dim scaleta_nuova As String = scalete
-                                Dim TabellaGenerica_b As DataRow = DEVICE_DATA.Tables("CalibrationScalings").NewRow
+                                Dim TabellaGenerica_b As DataRow = DeviceDataSet.Tables("CalibrationScalings").NewRow
                                 TabellaGenerica_b("ID") = scaleta_nuova
                                 ' Trim(Str(1)) stores the type as the string "1". The limit and
                                 ' breakpoint fields start empty or zero.
@@ -785,7 +785,7 @@ Public Class VirtualChannelsControl
                                 TabellaGenerica_b("G2") = T2
                                 TabellaGenerica_b("O2") = O2
 
-                                DEVICE_DATA.Tables("CalibrationScalings").Rows.Add(TabellaGenerica_b)
+                                DeviceDataSet.Tables("CalibrationScalings").Rows.Add(TabellaGenerica_b)
                                 rowMobD(columnMobD.ColumnName) = scaleta_nuova
 
                             End If
@@ -800,7 +800,7 @@ Public Class VirtualChannelsControl
                             Dim risultato() As String = Split(respars, ";") ' stringa
                             For ifenest As Integer = 0 To UBound(risultato)
 
-                                If DEVICE_DATA.Tables("Groups").Select("ID='" & risultato(ifenest).Replace("'", "''") & "'").Length = 0 Then
+                                If DeviceDataSet.Tables("Groups").Select("ID='" & risultato(ifenest).Replace("'", "''") & "'").Length = 0 Then
 
                                     Dim filtered_Groups_a As DataRow() = New DataRow(0) {}
                                     Dim contagrup As Integer = 0
@@ -814,9 +814,9 @@ Public Class VirtualChannelsControl
                                     End If
 
                                     If contagrup > 0 Then
-                                        Dim tabRowGruppo As System.Data.DataRow = DEVICE_DATA.Tables("Groups").NewRow
+                                        Dim tabRowGruppo As System.Data.DataRow = DeviceDataSet.Tables("Groups").NewRow
                                         'Copy All Values From New Table (source) into Current Table (Destination)
-                                        For Each tabColumnGroup As DataColumn In DEVICE_DATA.Tables("Groups").Columns
+                                        For Each tabColumnGroup As DataColumn In DeviceDataSet.Tables("Groups").Columns
                                             ' Only the group columns that exist in the source
                                             ' table are filled. Other columns keep the new row's
                                             ' defaults.
@@ -825,7 +825,7 @@ Public Class VirtualChannelsControl
                                             End If
                                         Next
 
-                                        DEVICE_DATA.Tables("Groups").Rows.Add(tabRowGruppo)
+                                        DeviceDataSet.Tables("Groups").Rows.Add(tabRowGruppo)
                                     End If
 
                                 End If
@@ -843,7 +843,7 @@ Public Class VirtualChannelsControl
 
                 MAXVirtualChannel = MAXVirtualChannel + 1
 
-                DEVICE_DATA.Tables(padr_e).Rows.Add(rowMobD)
+                DeviceDataSet.Tables(padr_e).Rows.Add(rowMobD)
 
                 contatore_record_Virtualchannels_inseriti = contatore_record_Virtualchannels_inseriti + 1
                 VirtualChannels_che_e_gia_presente.Add(CStr(sorgrgenteVirtualChannels("ID")))
@@ -867,14 +867,14 @@ Public Class VirtualChannelsControl
             ' Edit mode is switched on only while the changes are accepted, and the previous state
             ' returned here is restored right after. Delete and inherit follow the same pattern.
             Dim modifiche_a_altre_tabelle_ As Boolean = IMPOSTA_EDITA_TABELLE(True)
-            DEVICE_DATA.AcceptChanges()
+            DeviceDataSet.AcceptChanges()
 
             IMPOSTA_EDITA_TABELLE(modifiche_a_altre_tabelle_)
             DIM_REALE_TABELLEBase()
             ' record_corrente dovrebbe essere giusta anche qui
 
-            If DEVICE_DATA.Tables(padr_e).Rows.Count > 0 Then
-                Record_Corrente(DEVICE_DATA.Tables(padr_e).Rows.Count - 1, False)
+            If DeviceDataSet.Tables(padr_e).Rows.Count > 0 Then
+                Record_Corrente(DeviceDataSet.Tables(padr_e).Rows.Count - 1, False)
             End If
 
             CorreggiRappresentazioneVerticalScrollBarDataGridView(VIRTUALCHANNELS_ALL)
@@ -989,16 +989,16 @@ Public Class VirtualChannelsControl
         End If
 
         MAIN_FORM.Enabled = False
-        Dim dt_sorgente As System.Data.DataTable = DEVICE_DATA.Tables("VirtualChannels").Copy
-        DataSetUtilitiesModule.CopyTables(DEVICE_DATA.Tables("VirtualChannels"), dt_sorgente, "")
+        Dim dt_sorgente As System.Data.DataTable = DeviceDataSet.Tables("VirtualChannels").Copy
+        DataSetUtilitiesModule.CopyTables(DeviceDataSet.Tables("VirtualChannels"), dt_sorgente, "")
 
         DataSetUtilitiesModule.SortDataTable(dt_sorgente, PIPPO, " ASC")
-        DEVICE_DATA.Tables("VirtualChannels").Clear()
-        DataSetUtilitiesModule.CopyTables(dt_sorgente, DEVICE_DATA.Tables("VirtualChannels"), "")
+        DeviceDataSet.Tables("VirtualChannels").Clear()
+        DataSetUtilitiesModule.CopyTables(dt_sorgente, DeviceDataSet.Tables("VirtualChannels"), "")
         ImpostaSuModificatoImpostazioniLinguaDatiCorrenti(True)
         ' Accepting changes stops the re-inserted rows from appearing as added. The device is
         ' marked modified separately on the line above.
-        DEVICE_DATA.Tables("VirtualChannels").AcceptChanges()
+        DeviceDataSet.Tables("VirtualChannels").AcceptChanges()
         DIM_REALE_TABELLEBase()
         MAIN_FORM.Enabled = True
 
@@ -1030,11 +1030,11 @@ Public Class VirtualChannelsControl
 
         ' Unlike the page reload, -1 is passed on unchanged here. Only an index past the end is
         ' clamped to the last row.
-        If INDICE_RECORD_CHE_SICURAMENTE_C_È_ < DEVICE_DATA.Tables("VirtualChannels").Rows.Count Then
+        If INDICE_RECORD_CHE_SICURAMENTE_C_È_ < DeviceDataSet.Tables("VirtualChannels").Rows.Count Then
             Record_Corrente(INDICE_RECORD_CHE_SICURAMENTE_C_È_, False)
         Else
-            If DEVICE_DATA.Tables("VirtualChannels").Rows.Count > 0 Then
-                Record_Corrente(DEVICE_DATA.Tables("VirtualChannels").Rows.Count - 1, False)
+            If DeviceDataSet.Tables("VirtualChannels").Rows.Count > 0 Then
+                Record_Corrente(DeviceDataSet.Tables("VirtualChannels").Rows.Count - 1, False)
             Else
                 IndiceRecordCanaleVirtualeCorrenteBase0 = -1
             End If
@@ -1055,7 +1055,7 @@ Public Class VirtualChannelsControl
         Dim GroupIDToAdd As String
         Dim GroupIDFound As Boolean
 
-        If DEVICE_DATA.Tables("VirtualChannels").Rows.Count > 0 Then
+        If DeviceDataSet.Tables("VirtualChannels").Rows.Count > 0 Then
 
             If VIRTUALCHANNELS_AvailableGroups.Rows.Count > 0 Then
 
@@ -1090,7 +1090,7 @@ Public Class VirtualChannelsControl
 
     Private Sub VIRTUALCHANNELS_eliminaLinkAGruppo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles VIRTUALCHANNELS_eliminaLinkAGruppo.Click
 
-        If DEVICE_DATA.Tables("VirtualChannels").Rows.Count > 0 Then
+        If DeviceDataSet.Tables("VirtualChannels").Rows.Count > 0 Then
             If VIRTUALCHANNELS_Groups.Rows.Count > 0 Then
                 If VIRTUALCHANNELS_Groups.SelectedCells.Count > 0 Then
                     Select_and_Scroll_first_Row(VIRTUALCHANNELS_ALL)
@@ -1140,17 +1140,17 @@ Public Class VirtualChannelsControl
         Loop While Val(risposta) = 0 Or Val(risposta) > 100
 
         Me.Visible = False
-        PrimaRiga = DEVICE_DATA.Tables("VirtualChannels").Rows.Count
+        PrimaRiga = DeviceDataSet.Tables("VirtualChannels").Rows.Count
         ' For example, with 5 rows and an answer of 3, the new rows are 5 to 7.
-        UltimaRiga = DEVICE_DATA.Tables("VirtualChannels").Rows.Count + CInt(Val(risposta)) - 1
+        UltimaRiga = DeviceDataSet.Tables("VirtualChannels").Rows.Count + CInt(Val(risposta)) - 1
 
         For contatore As Integer = 1 To CInt(Val(risposta))
-            Dim nuovoIndice As Integer = AGGIUNGI_CANALE_VIRTUALE(DEVICE_DATA.Tables("VirtualChannels"), "", "", "", "", "", 1, 1, "", "", 0, 0.0, "", 0, 1, False, 0, True, "", False, False, False, False)
+            Dim nuovoIndice As Integer = AGGIUNGI_CANALE_VIRTUALE(DeviceDataSet.Tables("VirtualChannels"), "", "", "", "", "", 1, 1, "", "", 0, 0.0, "", 0, 1, False, 0, True, "", False, False, False, False)
         Next
 
         ' Inheritance is offered only when at least one channel existed before this add, so there
         ' is a source to choose.
-        If DEVICE_DATA.Tables("VirtualChannels").Rows.Count - Val(risposta) > 0 Then
+        If DeviceDataSet.Tables("VirtualChannels").Rows.Count - Val(risposta) > 0 Then
             VIRTUALCHANNELS_ALL.ClearSelection()
             For riga As Integer = PrimaRiga To UltimaRiga
                 ' One cell per new row is selected, because InheritSelectedRows works on the rows
@@ -1165,7 +1165,7 @@ Public Class VirtualChannelsControl
         If MODALITA_ESPERTO Then DIM_REALE_TABELLEBase()
         CorreggiRappresentazioneVerticalScrollBarDataGridView(VIRTUALCHANNELS_ALL)
 
-        If DEVICE_DATA.Tables("VirtualChannels").Rows.Count > 0 Then Record_Corrente(DEVICE_DATA.Tables("VirtualChannels").Rows.Count - 1, False)
+        If DeviceDataSet.Tables("VirtualChannels").Rows.Count > 0 Then Record_Corrente(DeviceDataSet.Tables("VirtualChannels").Rows.Count - 1, False)
 
         CorreggiRappresentazioneVerticalScrollBarDataGridView(VIRTUALCHANNELS_ALL)
         RowEnterAttivo(INDICE_RIGA_CORRENTE_GRIGLIA(VIRTUALCHANNELS_ALL))
@@ -1178,13 +1178,13 @@ Public Class VirtualChannelsControl
     ''' expert mode every row that has a selected cell is deleted after confirmation.
     ''' </summary>
     Private Sub OnDeleteVariable()
-        If DEVICE_DATA.Tables("VirtualChannels").Rows.Count > 0 Then
+        If DeviceDataSet.Tables("VirtualChannels").Rows.Count > 0 Then
             Dim RecordCorrente As Integer
             Dim vecchioStatoEdita As Boolean
 
             ' Outside expert mode only the last channel can be deleted.
             If Not MODALITA_ESPERTO Then
-                If Not (IndiceRecordCanaleVirtualeCorrenteBase0 = DEVICE_DATA.Tables("VirtualChannels").Rows.Count - 1) Then
+                If Not (IndiceRecordCanaleVirtualeCorrenteBase0 = DeviceDataSet.Tables("VirtualChannels").Rows.Count - 1) Then
                     Dim parametriMessaggio() As String = {""}
                     MESSAGGIO_LINGUA(LINGUA_PUBLIC_DLL, GRUPPO_DI_APP_DEVEDITOR, ID_LINGUA_IN_USO, MsgBoxStyle.OkOnly, 29, parametriMessaggio)
                     Return
@@ -1224,18 +1224,18 @@ Public Class VirtualChannelsControl
                     ' the same rows. The grid row index is assumed to equal the table row index.
                     For k As Integer = righeSelezionate.Count - 1 To 0 Step -1
                         Dim indiceRiga As Integer = righeSelezionate(k)
-                        If Not (DEVICE_DATA.Tables("VirtualChannels").Rows(indiceRiga).RowState = DataRowState.Deleted) Then
+                        If Not (DeviceDataSet.Tables("VirtualChannels").Rows(indiceRiga).RowState = DataRowState.Deleted) Then
                             Dim rigaDaEliminare As DataRow = CType(VIRTUALCHANNELS_ALL.Rows(indiceRiga).DataBoundItem, DataRowView).Row
                             rigaDaEliminare.Delete()
                         End If
                     Next
-                    DEVICE_DATA.Tables("VirtualChannels").AcceptChanges()
+                    DeviceDataSet.Tables("VirtualChannels").AcceptChanges()
                 End If
             End If
 
             Me.Visible = False
             vecchioStatoEdita = IMPOSTA_EDITA_TABELLE(True)
-            DEVICE_DATA.Tables("VirtualChannels").AcceptChanges()
+            DeviceDataSet.Tables("VirtualChannels").AcceptChanges()
             IMPOSTA_EDITA_TABELLE(vecchioStatoEdita)
             ImpostaSuModificatoImpostazioniLinguaDatiCorrenti(True)
             DIM_REALE_TABELLEBase()
@@ -1249,11 +1249,11 @@ Public Class VirtualChannelsControl
 
             ' The same index stays current if it still exists, otherwise the new last row. When
             ' the table is now empty, no record is selected.
-            If RecordCorrente < DEVICE_DATA.Tables("VirtualChannels").Rows.Count Then
+            If RecordCorrente < DeviceDataSet.Tables("VirtualChannels").Rows.Count Then
                 Record_Corrente(RecordCorrente, False)
             Else
-                If DEVICE_DATA.Tables("VirtualChannels").Rows.Count > 0 Then
-                    RecordCorrente = DEVICE_DATA.Tables("VirtualChannels").Rows.Count - 1
+                If DeviceDataSet.Tables("VirtualChannels").Rows.Count > 0 Then
+                    RecordCorrente = DeviceDataSet.Tables("VirtualChannels").Rows.Count - 1
                     Record_Corrente(RecordCorrente, False)
                 End If
             End If
@@ -1271,9 +1271,9 @@ Public Class VirtualChannelsControl
     ''' last row, and with no rows it is always disabled.
     ''' </summary>
     Private Sub RowEnterAttivo(ByVal rowIndex As Integer)
-        If DEVICE_DATA.Tables("VirtualChannels").Rows.Count > 0 Then
+        If DeviceDataSet.Tables("VirtualChannels").Rows.Count > 0 Then
             If Not MODALITA_ESPERTO Then
-                If Not (rowIndex = DEVICE_DATA.Tables("VirtualChannels").Rows.Count - 1) Then
+                If Not (rowIndex = DeviceDataSet.Tables("VirtualChannels").Rows.Count - 1) Then
                     VirtualChannelsNavigator_DeleteItem.Enabled = False
                 Else
                     VirtualChannelsNavigator_DeleteItem.Enabled = True
@@ -1294,7 +1294,7 @@ Public Class VirtualChannelsControl
         Dim righeOrigine As DataRow() = New DataRow(-1) {}
         Dim annulla As Boolean = False
 
-        If DEVICE_DATA.Tables("VirtualChannels").Rows.Count = 0 Then Return
+        If DeviceDataSet.Tables("VirtualChannels").Rows.Count = 0 Then Return
         If VIRTUALCHANNELS_ALL.SelectedCells.Count = 0 Then Return
 
         Dim righeSelezionate As New List(Of Integer)
@@ -1316,7 +1316,7 @@ Public Class VirtualChannelsControl
         OPERAZIONE_IN_CORSO = True
         frm = New FrmListaOggettiDaEreditare()
         EvneZa.Carico_lingua_form(LINGUA_PUBLIC_DLL, ID_LINGUA_IN_USO, frm, "frmListaStringhePlain", True)
-        frm.Text = MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "LISTTITLE_SOURCE", Nothing)
+        frm.Text = GetLangItem("frmDeviceEditor", "LISTTITLE_SOURCE", Nothing)
 
         frm.My_FieldList = New DataTable()
         frm.My_FieldList = FIELD_SETTINGS_DATASET.Tables("VirtualChannels_FieldSettings").Copy()
@@ -1341,11 +1341,11 @@ Public Class VirtualChannelsControl
 
         frm.My_FieldColumnNamesToShow = New String(2, 1) {}
         frm.My_FieldColumnNamesToShow(0, 0) = "Inheritable"
-        frm.My_FieldColumnNamesToShow(0, 1) = MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "LIST_FIELDLIST_INHERITABLE", Nothing)
+        frm.My_FieldColumnNamesToShow(0, 1) = GetLangItem("frmDeviceEditor", "LIST_FIELDLIST_INHERITABLE", Nothing)
         frm.My_FieldColumnNamesToShow(1, 0) = "TranslatedName"
-        frm.My_FieldColumnNamesToShow(1, 1) = MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "LIST_FIELDLIST_FIELDNAME", Nothing)
+        frm.My_FieldColumnNamesToShow(1, 1) = GetLangItem("frmDeviceEditor", "LIST_FIELDLIST_FIELDNAME", Nothing)
         frm.My_FieldColumnNamesToShow(2, 0) = "Content"
-        frm.My_FieldColumnNamesToShow(2, 1) = MY_COMMON_GETTEXT_FUNCTION("frmDeviceEditor", "LIST_FIELDLIST_CONTENT", Nothing)
+        frm.My_FieldColumnNamesToShow(2, 1) = GetLangItem("frmDeviceEditor", "LIST_FIELDLIST_CONTENT", Nothing)
         frm.CaricaCampi()
 
         frm.My_RecordsCount = 0
@@ -1355,7 +1355,7 @@ Public Class VirtualChannelsControl
         ' dialog is not shown.
         filtro = "(ID <> '')"
         frm.My_VariableListRowfilter = ""
-        frm.My_List = DEVICE_DATA.Tables("VirtualChannels").Copy()
+        frm.My_List = DeviceDataSet.Tables("VirtualChannels").Copy()
         DataSetUtilitiesModule.DataTableSelect(frm.My_List, filtro)
         frm.My_List.AcceptChanges()
         If frm.My_List.Rows.Count = 0 Then
@@ -1386,7 +1386,7 @@ Public Class VirtualChannelsControl
             ' in that list and CAMPO_EREDITABILE accepts it.
             SALVA_IMPOSTAZIONI_CAMPI(frm.My_FieldList, "VirtualChannels")
             filtroRecord = "(ID = '" & CStr(frm.My_Record(0)("ID")).Replace("'", "''") & "')"
-            righeOrigine = DEVICE_DATA.Tables("VirtualChannels").Select(filtroRecord)
+            righeOrigine = DeviceDataSet.Tables("VirtualChannels").Select(filtroRecord)
             ' The source ID must resolve to exactly one row, otherwise nothing is copied.
             RiduciRigheInBaseACase2(righeOrigine, "ID", CStr(frm.My_Record(0)("ID")), True)
             If Not (righeOrigine.Length = 1) Then annulla = True
@@ -1404,7 +1404,7 @@ Public Class VirtualChannelsControl
                 ' Grid row indices are used directly as table row indices.
                 rigaDestinazione = righeSelezionate(k)
 
-                For Each colonna As DataColumn In DEVICE_DATA.Tables("VirtualChannels").Columns
+                For Each colonna As DataColumn In DeviceDataSet.Tables("VirtualChannels").Columns
                     campoTrovato = False
                     For Each campo As DataRow In frm.My_FieldList.Rows
                         If CStr(campo("Name")) = colonna.ColumnName Then
@@ -1413,17 +1413,17 @@ Public Class VirtualChannelsControl
                         End If
                     Next
                     If campoTrovato And CAMPO_EREDITABILE("VirtualChannels", colonna.ColumnName) Then
-                        DEVICE_DATA.Tables("VirtualChannels").Rows(rigaDestinazione)(colonna) = righeOrigine(0)(colonna)
+                        DeviceDataSet.Tables("VirtualChannels").Rows(rigaDestinazione)(colonna) = righeOrigine(0)(colonna)
                     End If
                 Next
 
                 ' Each target row is re-read after the copy. The success flag is not checked here.
-                Call_LeggiPropertyInDeviceEditorCSectionGridView(MODALITA_ESPERTO, DEVICE_DATA.Tables("VirtualChannels").Rows(rigaDestinazione), OK_leggiCONTROLLO)
+                Call_LeggiPropertyInDeviceEditorCSectionGridView(MODALITA_ESPERTO, DeviceDataSet.Tables("VirtualChannels").Rows(rigaDestinazione), OK_leggiCONTROLLO)
             Next
 
             ImpostaSuModificatoImpostazioniLinguaDatiCorrenti(True)
             vecchioStatoEdita = IMPOSTA_EDITA_TABELLE(True)
-            DEVICE_DATA.Tables("VirtualChannels").AcceptChanges()
+            DeviceDataSet.Tables("VirtualChannels").AcceptChanges()
             IMPOSTA_EDITA_TABELLE(vecchioStatoEdita)
         End If
 
@@ -1436,8 +1436,8 @@ Public Class VirtualChannelsControl
     ''' A DBNull format leaves property item 33 unchanged.
     ''' </summary>
     Private Sub AggiornaFormato()
-        If Not IsDBNull(DEVICE_DATA.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("Format")) Then
-            VirtualChannelsBar.ChangeItem(33, Nothing, CStr(DEVICE_DATA.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("Format")), Nothing, True, True, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+        If Not IsDBNull(DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("Format")) Then
+            VirtualChannelsBar.ChangeItem(33, Nothing, CStr(DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("Format")), Nothing, True, True, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
         End If
     End Sub
 
@@ -1446,25 +1446,25 @@ Public Class VirtualChannelsControl
     ''' can change its data.
     ''' </summary>
     Private Sub AggiornaLimitiGrafico()
-        If IsDBNull(DEVICE_DATA.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("MinGraph")) Then
-            DEVICE_DATA.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("MinGraph") = 0
+        If IsDBNull(DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("MinGraph")) Then
+            DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("MinGraph") = 0
         End If
-        VirtualChannelsBar.ChangeItem(22, Nothing, CStr(DEVICE_DATA.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("MinGraph")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+        VirtualChannelsBar.ChangeItem(22, Nothing, CStr(DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("MinGraph")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
 
-        If IsDBNull(DEVICE_DATA.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("MaxGraph")) Then
-            DEVICE_DATA.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("MaxGraph") = 0
+        If IsDBNull(DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("MaxGraph")) Then
+            DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("MaxGraph") = 0
         End If
-        VirtualChannelsBar.ChangeItem(25, Nothing, CStr(DEVICE_DATA.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("MaxGraph")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+        VirtualChannelsBar.ChangeItem(25, Nothing, CStr(DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("MaxGraph")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
 
-        If IsDBNull(DEVICE_DATA.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("Min")) Then
-            DEVICE_DATA.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("Min") = 0
+        If IsDBNull(DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("Min")) Then
+            DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("Min") = 0
         End If
-        VirtualChannelsBar.ChangeItem(21, Nothing, CStr(DEVICE_DATA.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("Min")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+        VirtualChannelsBar.ChangeItem(21, Nothing, CStr(DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("Min")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
 
-        If IsDBNull(DEVICE_DATA.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("Max")) Then
-            DEVICE_DATA.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("Max") = 0
+        If IsDBNull(DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("Max")) Then
+            DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("Max") = 0
         End If
-        VirtualChannelsBar.ChangeItem(26, Nothing, CStr(DEVICE_DATA.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("Max")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+        VirtualChannelsBar.ChangeItem(26, Nothing, CStr(DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0)("Max")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
     End Sub
 
 #End Region

@@ -88,15 +88,15 @@ Partial Public Class BpControl
         MonoIDList.Clear()
         ' Descriptions and IDs are added in pairs. Both lookup functions rely on index x of
         ' MonoNameList matching index x of MonoIDList.
-        MonoNameList.Add(GetLangString("Lists", "MONO100"))
+        MonoNameList.Add(GetLangItem("Lists", "MONO100"))
         MonoIDList.Add(0)
-        MonoNameList.Add(GetLangString("Lists", "MONO101"))
+        MonoNameList.Add(GetLangItem("Lists", "MONO101"))
         MonoIDList.Add(1)
-        MonoNameList.Add(GetLangString("Lists", "MONO102"))
+        MonoNameList.Add(GetLangItem("Lists", "MONO102"))
         MonoIDList.Add(2)
-        MonoNameList.Add(GetLangString("Lists", "MONO103"))
+        MonoNameList.Add(GetLangItem("Lists", "MONO103"))
         MonoIDList.Add(3)
-        MonoNameList.Add(GetLangString("Lists", "MONO104"))
+        MonoNameList.Add(GetLangItem("Lists", "MONO104"))
         MonoIDList.Add(4)
 
         '###### inizialiamo e definiamo la propertycontrol
@@ -117,13 +117,13 @@ Partial Public Class BpControl
         ' The dictionary keys are item IDs used later by ChangeItem, SetItemIsInError and
         ' GetItemIsInError. Changing a key means changing every numeric reference to it in this
         ' class.
-        BpItems.Add(96, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "FactoryName", GetLangString("frmDeviceEditor", "LABEL_CH_FACTORYNAME"), PROPERTYCONTROL_ITEMTYPE.EditSelectRowControl, FactoryNameCtl, Nothing, Nothing, True, False, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        BpItems.Add(90, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Label", GetLangString("frmDeviceEditor", "LABEL_C_LABEL"), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, False, False, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        BpItems.Add(96, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "FactoryName", GetLangItem("frmDeviceEditor", "LABEL_CH_FACTORYNAME"), PROPERTYCONTROL_ITEMTYPE.EditSelectRowControl, FactoryNameCtl, Nothing, Nothing, True, False, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        BpItems.Add(90, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Label", GetLangItem("frmDeviceEditor", "LABEL_C_LABEL"), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, False, False, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
 
         ' The point count is limited to 1..65535 through the item's minimum and maximum.
         Dim MinDefault As Double = 1
         Dim MaxDefault As Double = 65535
-        BpItems.Add(91, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Count", GetLangString("frmDeviceEditor", "LABEL_C_BPCOUNT"), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, False, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, MinDefault, MaxDefault, "", False))
+        BpItems.Add(91, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Count", GetLangItem("frmDeviceEditor", "LABEL_C_BPCOUNT"), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, False, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, MinDefault, MaxDefault, "", False))
 
         Dim IncrementSelectedCtl As New ValnoTix.EditSelectRowControl
         IncrementSelectedCtl.Name = "IncrementID"
@@ -131,12 +131,12 @@ Partial Public Class BpControl
         IncrementSelectedCtl.Clear.Visible = True
         IncrementSelectedCtl.Edit.Visible = True
         IncrementSelectedCtl.Select.Visible = True
-        Me.ToolTip1.SetToolTip(IncrementSelectedCtl.Edit, GetLangString("frmDeviceEditor", "BUTTON_COMMON_GO_TO_INCREMENT"))
-        Me.ToolTip1.SetToolTip(IncrementSelectedCtl.Select, GetLangString("frmDeviceEditor", "BUTTON_COMMON_INCREMENT_LIST"))
-        BpItems.Add(95, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "IncrementID", GetLangString("frmDeviceEditor", "LABEL_X_USEDINCREMENTID"), PROPERTYCONTROL_ITEMTYPE.EditSelectRowControl, IncrementSelectedCtl, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        Me.ToolTip1.SetToolTip(IncrementSelectedCtl.Edit, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_GO_TO_INCREMENT"))
+        Me.ToolTip1.SetToolTip(IncrementSelectedCtl.Select, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_INCREMENT_LIST"))
+        BpItems.Add(95, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "IncrementID", GetLangItem("frmDeviceEditor", "LABEL_X_USEDINCREMENTID"), PROPERTYCONTROL_ITEMTYPE.EditSelectRowControl, IncrementSelectedCtl, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
 
-        BpItems.Add(92, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Monotonicity", GetLangString("frmDeviceEditor", "LABEL_C_MONO"), PROPERTYCONTROL_ITEMTYPE.Combobox, Nothing, Nothing, MonoNameList, False, True, BpBar.EnabledControlForeColor, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        mypropertyGroups.Add(0, New ValnoTix.Types.propertyGroup(GetLangString("frmDeviceEditor", "LABEL_CH_MAINPROPERTYGROUP"), BpItems, True, True))
+        BpItems.Add(92, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Monotonicity", GetLangItem("frmDeviceEditor", "LABEL_C_MONO"), PROPERTYCONTROL_ITEMTYPE.Combobox, Nothing, Nothing, MonoNameList, False, True, BpBar.EnabledControlForeColor, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        mypropertyGroups.Add(0, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_MAINPROPERTYGROUP"), BpItems, True, True))
 
         '###### gruppo scalings #######################################################################################
         Dim ScalingsItems As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
@@ -146,24 +146,24 @@ Partial Public Class BpControl
         myScalingsSelectedCtl.Name = PrefissoCalibrations & "ScalingID"
         myScalingsSelectedCtl.ScalingFormula_Name.Font = New System.Drawing.Font(myScalingsSelectedCtl.ScalingFormula_Name.Font.FontFamily, myScalingsSelectedCtl.ScalingFormula_Name.Font.Size * BpBar.FontScale)
         myScalingsSelectedCtl.ScalingFormula_Name.Text = mystring
-        Me.ToolTip1.SetToolTip(myScalingsSelectedCtl.EditScalingOrFormula, GetLangString("frmDeviceEditor", "BUTTON_COMMON_GO_TO_SCALING_FORMULA"))
-        Me.ToolTip1.SetToolTip(myScalingsSelectedCtl.SelectScaling, GetLangString("frmDeviceEditor", "BUTTON_COMMON_SCALING_LIST"))
-        Me.ToolTip1.SetToolTip(myScalingsSelectedCtl.SelectFormula, GetLangString("frmDeviceEditor", "BUTTON_COMMON_FORMULA_LIST"))
+        Me.ToolTip1.SetToolTip(myScalingsSelectedCtl.EditScalingOrFormula, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_GO_TO_SCALING_FORMULA"))
+        Me.ToolTip1.SetToolTip(myScalingsSelectedCtl.SelectScaling, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_SCALING_LIST"))
+        Me.ToolTip1.SetToolTip(myScalingsSelectedCtl.SelectFormula, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_FORMULA_LIST"))
 
         ' Scaling and formula share this one item. The event name tells which of its buttons was
         ' used.
-        ScalingsItems.Add(20, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "ScalingOrFormulaID", GetLangString("frmDeviceEditor", "LABEL_C_SCALINGID"), PROPERTYCONTROL_ITEMTYPE.EditSelectRowControl, myScalingsSelectedCtl, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        ScalingsItems.Add(21, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Min", GetLangString("frmDeviceEditor", "LABEL_C_MIN"), PROPERTYCONTROL_ITEMTYPE.ReadOnlyTextBox, Nothing, Nothing, Nothing, False, True, BpBar.EnabledControlForeColor, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        ScalingsItems.Add(22, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "MinEdit", GetLangString("frmDeviceEditor", "LABEL_C_MINEDIT"), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        ScalingsItems.Add(25, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "MaxEdit", GetLangString("frmDeviceEditor", "LABEL_C_MAXEDIT"), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        ScalingsItems.Add(26, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Max", GetLangString("frmDeviceEditor", "LABEL_C_MAX"), PROPERTYCONTROL_ITEMTYPE.ReadOnlyTextBox, Nothing, Nothing, Nothing, False, True, BpBar.EnabledControlForeColor, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        mypropertyGroups.Add(2, New ValnoTix.Types.propertyGroup(GetLangString("frmDeviceEditor", "LABEL_CH_ENGPROPERTYGROUP"), ScalingsItems, True, True))
+        ScalingsItems.Add(20, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "ScalingOrFormulaID", GetLangItem("frmDeviceEditor", "LABEL_C_SCALINGID"), PROPERTYCONTROL_ITEMTYPE.EditSelectRowControl, myScalingsSelectedCtl, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        ScalingsItems.Add(21, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Min", GetLangItem("frmDeviceEditor", "LABEL_C_MIN"), PROPERTYCONTROL_ITEMTYPE.ReadOnlyTextBox, Nothing, Nothing, Nothing, False, True, BpBar.EnabledControlForeColor, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        ScalingsItems.Add(22, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "MinEdit", GetLangItem("frmDeviceEditor", "LABEL_C_MINEDIT"), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        ScalingsItems.Add(25, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "MaxEdit", GetLangItem("frmDeviceEditor", "LABEL_C_MAXEDIT"), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        ScalingsItems.Add(26, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Max", GetLangItem("frmDeviceEditor", "LABEL_C_MAX"), PROPERTYCONTROL_ITEMTYPE.ReadOnlyTextBox, Nothing, Nothing, Nothing, False, True, BpBar.EnabledControlForeColor, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        mypropertyGroups.Add(2, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_ENGPROPERTYGROUP"), ScalingsItems, True, True))
 
         '###### gruppo ui #############################################################################################
         Dim UIItems As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
-        UIItems.Add(33, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Format", GetLangString("frmDeviceEditor", "LABEL_C_FORMAT"), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        UIItems.Add(34, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Unit", GetLangString("frmDeviceEditor", "LABEL_C_UNIT"), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        mypropertyGroups.Add(3, New ValnoTix.Types.propertyGroup(GetLangString("frmDeviceEditor", "LABEL_CH_UIPROPERTYGROUP"), UIItems, True, True))
+        UIItems.Add(33, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Format", GetLangItem("frmDeviceEditor", "LABEL_C_FORMAT"), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        UIItems.Add(34, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Unit", GetLangItem("frmDeviceEditor", "LABEL_C_UNIT"), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        mypropertyGroups.Add(3, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_UIPROPERTYGROUP"), UIItems, True, True))
 
         '###### gruppo reference channel #############################################################################
         Dim cItem As New Dictionary(Of Integer, propertyItem)
@@ -173,11 +173,11 @@ Partial Public Class BpControl
         ReferenceChannelCtl.Select.Visible = True
         ReferenceChannelCtl.Clear.Visible = True
         ReferenceChannelCtl.Edit.Visible = False
-        cItem.Add(93, New propertyItem(PrefissoCalibrations & "ReferenceChannel", GetLangString("frmDeviceEditor", "LABEL_C_REFERENCECHANNEL"), PROPERTYCONTROL_ITEMTYPE.EditSelectRowControl, ReferenceChannelCtl, Nothing, Nothing, False, False, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        cItem.Add(93, New propertyItem(PrefissoCalibrations & "ReferenceChannel", GetLangItem("frmDeviceEditor", "LABEL_C_REFERENCECHANNEL"), PROPERTYCONTROL_ITEMTYPE.EditSelectRowControl, ReferenceChannelCtl, Nothing, Nothing, False, False, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
         ' This item has an empty name, so the event handler ignores it. It is only updated from
         ' code.
-        cItem.Add(94, New propertyItem("", GetLangString("frmDeviceEditor", "LABEL_C_REFERENCECHANNELSCALING"), PROPERTYCONTROL_ITEMTYPE.ReadOnlyTextBox, Nothing, Nothing, Nothing, False, False, BpBar.EnabledControlForeColor, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        mypropertyGroups.Add(8, New ValnoTix.Types.propertyGroup(GetLangString("frmDeviceEditor", "LABEL_CH_REFERENCECHANNELPROPERTYGROUP"), cItem, True, True))
+        cItem.Add(94, New propertyItem("", GetLangItem("frmDeviceEditor", "LABEL_C_REFERENCECHANNELSCALING"), PROPERTYCONTROL_ITEMTYPE.ReadOnlyTextBox, Nothing, Nothing, Nothing, False, False, BpBar.EnabledControlForeColor, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        mypropertyGroups.Add(8, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_REFERENCECHANNELPROPERTYGROUP"), cItem, True, True))
 
         '###### finalizziamo l'add dei group ##########################################################################
         BpBar.AddGroups(mypropertyGroups)
@@ -525,7 +525,7 @@ Partial Public Class BpControl
         If IsTheApplicationConnectedToAnSQLdatabase = True Then
             Dim mylist As New FrmListaStringhePlain
             Carico_lingua_form(rm, cultureInfo, mylist, "frmListaStringhePlain", True)
-            mylist.Text = GetLangString("frmDeviceEditor", "LISTTITLE_SOURCE")
+            mylist.Text = GetLangItem("frmDeviceEditor", "LISTTITLE_SOURCE")
             mylist.My_MultiSelectFlag = False
             mylist.My_RecordsCount = 0
             mylist.My_Record = Nothing
@@ -550,12 +550,12 @@ Partial Public Class BpControl
             mylist.My_ColumnNameToSort = ""
             mylist.My_List = EditSession.Tables("Channels").Copy
             DataTableSelect(mylist.My_List, myrowfilter, "FactoryName")
-            mylist.My_ColumnNamesToShowInTheVariableList = New String(0, 1) {{"FactoryName", GetLangString("frmDeviceEditor", "LABEL_C_FACTORYNAME")}}
+            mylist.My_ColumnNamesToShowInTheVariableList = New String(0, 1) {{"FactoryName", GetLangItem("frmDeviceEditor", "LABEL_C_FACTORYNAME")}}
             mylist.CaricaValori()
             ' AllowEdit is forced on only while the modal list is open, then restored.
             Dim BakAllowEdit As Boolean = AllowEdit
             AllowEdit = True
-            mylist.ShowDialog(DeviceEditorForm)
+            mylist.ShowDialog(frmDeviceEditor)
             AllowEdit = BakAllowEdit
             If mylist.My_Record IsNot Nothing Then
                 test = mylist.My_Record(0).Item("FactoryName")
@@ -1245,7 +1245,7 @@ Partial Public Class BpControl
         If IsTheApplicationConnectedToAnSQLdatabase = True Then
             Dim mylist As New FrmListaStringhePlain
             Carico_lingua_form(rm, cultureInfo, mylist, "frmListaStringhePlain", True)
-            mylist.Text = GetLangString("frmDeviceEditor", "LISTTITLE_SHAREDAXIS")
+            mylist.Text = GetLangItem("frmDeviceEditor", "LISTTITLE_SHAREDAXIS")
             mylist.My_MultiSelectFlag = False
             mylist.My_RecordsCount = 0
             mylist.My_Record = Nothing
@@ -1254,11 +1254,11 @@ Partial Public Class BpControl
             mylist.My_Rowfilter = "(FactoryName <> '') AND (Validated=true) AND (CalibrationTypeID='" & NUM_CalTyp & "')"
             mylist.My_ColumnNameToSort = "FactoryName"
 
-            mylist.My_ColumnNamesToShowInTheVariableList = New String(0, 1) {{"FactoryName", GetLangString("frmDeviceEditor", "LABEL_C_FACTORYNAME")}}
+            mylist.My_ColumnNamesToShowInTheVariableList = New String(0, 1) {{"FactoryName", GetLangItem("frmDeviceEditor", "LABEL_C_FACTORYNAME")}}
             mylist.CaricaValori()
             Dim BakAllowEdit As Boolean = AllowEdit
             AllowEdit = True
-            mylist.ShowDialog(DeviceEditorForm)
+            mylist.ShowDialog(frmDeviceEditor)
             AllowEdit = BakAllowEdit
 
             If mylist.My_Record IsNot Nothing Then

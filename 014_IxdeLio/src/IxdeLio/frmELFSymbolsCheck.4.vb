@@ -146,8 +146,8 @@ Partial Public Class FrmELFSymbolsCheck
         ' Prefix mode shows both tabs. Pattern mode shows only "Completa", which is then
         ' TabPages(0).
         If SearchModePrefix.Checked Then
-            ListsTabControl.TabPages.Add("Strutturata", ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("frmELFSymbolsCheck", "TAB0", Nothing))
-            ListsTabControl.TabPages.Add("Completa", ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("frmELFSymbolsCheck", "TAB1", Nothing))
+            ListsTabControl.TabPages.Add("Strutturata", GetLangItem("frmELFSymbolsCheck", "TAB0", Nothing))
+            ListsTabControl.TabPages.Add("Completa", GetLangItem("frmELFSymbolsCheck", "TAB1", Nothing))
 
             ' Carica la lista nella prima form
             ListsTabControl.TabPages(0).Controls.Add(Me.Vvy01Ped2lH)
@@ -158,15 +158,15 @@ Partial Public Class FrmELFSymbolsCheck
             KXK01XJAARA.Dock = DockStyle.Fill
 
             ' toolTip
-            GetTipProvided.SetToolTip(NewName, ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("ToolTip", "PREFIX", Nothing))
+            GetTipProvided.SetToolTip(NewName, GetLangItem("ToolTip", "PREFIX", Nothing))
         Else
-            ListsTabControl.TabPages.Add("Completa", ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("frmELFSymbolsCheck", "TAB1", Nothing))
+            ListsTabControl.TabPages.Add("Completa", GetLangItem("frmELFSymbolsCheck", "TAB1", Nothing))
 
             ListsTabControl.TabPages(0).Controls.Add(Me.KXK01XJAARA)
             KXK01XJAARA.Dock = DockStyle.Fill
 
             ' toolTip
-            GetTipProvided.SetToolTip(NewName, ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("ToolTip", "REGULAREXPRESSION", Nothing))
+            GetTipProvided.SetToolTip(NewName, GetLangItem("ToolTip", "REGULAREXPRESSION", Nothing))
         End If
         ' Aggiorna l'interfaccia in base ai dati sul database
         AggiornaUIDaDatabase(False)

@@ -59,7 +59,7 @@ Partial Friend Class frmDeviceEditor
             ' TabPages while For Each walks it would break the enumeration.
             Dim _TabElementoDaRimuovere As TabPage = Nothing
 
-            For Each _tb As TabPage In MDIPrincipale.TabCalibrationsObjects.TabPages
+            For Each _tb As TabPage In Me.TabCalibrationsObjects.TabPages
                 If _tb.Name = "TabPageCalibrationSharedAxes" Then
                     _trovato = True
                     _TabElementoDaRimuovere = _tb
@@ -69,7 +69,7 @@ Partial Friend Class frmDeviceEditor
 
 
             If _trovato Then
-                MDIPrincipale.TabCalibrationsObjects.TabPages.Remove(_TabElementoDaRimuovere)
+                Me.TabCalibrationsObjects.TabPages.Remove(_TabElementoDaRimuovere)
             End If
 
         Else
@@ -152,7 +152,7 @@ Partial Friend Class frmDeviceEditor
                 End If
 
                 ' ... the ELFName element state into the tree is set to Disabled (and the panel is disabled too, for not allowing any modfications)
-                MDIPrincipale.StatoELF.Enabled = False
+                Me.StatoELF.Enabled = False
             Else
                 ExclusionsGroup.Visible = True
                 InclusionsGroup.Visible = True
@@ -162,12 +162,12 @@ Partial Friend Class frmDeviceEditor
                 ToolTip1.SetToolTip(ELFDateBox, "")
                 ' ... otherwise, the ELFName element state into the tree is set to Enabled
 
-                MDIPrincipale.StatoELF.Enabled = True
+                Me.StatoELF.Enabled = True
             End If
 
             ' The instant-validate button is shown only when StatoELF was enabled just above,
             ' which happens only when ELFExists succeeded.
-            validaIstantaneo.Visible = MDIPrincipale.StatoELF.Enabled
+            validaIstantaneo.Visible = Me.StatoELF.Enabled
 
             ElfStringIDNameBox.Text = StringaNonNull(ChannelGlobalDS.Tables("ELFData").Rows(0), "ELFIDStringName")
             Dim _errore As String = ""

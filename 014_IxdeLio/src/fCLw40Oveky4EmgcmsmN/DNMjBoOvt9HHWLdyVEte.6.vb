@@ -62,10 +62,10 @@ Partial Friend Class frmDeviceEditor
 
         ' After the special functions, each calibration table is passed again together with its
         ' matching list.
-        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(dlZ0ikTLn3y(), o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables("CalibrationCurves"))
-        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(AN10ipcp6vF(), o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables("CalibrationMaps"))
-        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(XD40iVC54UG(), o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables("CalibrationCuboids"))
-        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(Oy10i99DqAQ(), o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables("CalibrationSharedAxes"))
+        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(dlZ0ikTLn3y(), DeviceDataSet.Tables("CalibrationCurves"))
+        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(AN10ipcp6vF(), DeviceDataSet.Tables("CalibrationMaps"))
+        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(XD40iVC54UG(), DeviceDataSet.Tables("CalibrationCuboids"))
+        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(Oy10i99DqAQ(), DeviceDataSet.Tables("CalibrationSharedAxes"))
         u7m9xa00ThIPqItsxYvl.qEA0QXFTqKd()
     End Sub
 
@@ -75,9 +75,9 @@ Partial Friend Class frmDeviceEditor
             ' NewKernel reflects the device's current kernel type. Only a change that differs from
             ' it does anything.
             If ((KernelCombo.SelectedIndex = 0) And (o3Gxkr0IjStCC3rjNF9N.Kr90Oyc5l0T(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ).NewKernel)) Then
-                If (o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables.Contains("PrgProgrammerHeader")) Then
+                If (DeviceDataSet.Tables.Contains("PrgProgrammerHeader")) Then
                     If (KCTrng0oT2dj3udaLT40.g6H0oBlha6s(yiBvCJ0OoY60rL7fBEW7.S6n0OfXtITd, yiBvCJ0OoY60rL7fBEW7.pZo0OZtVnpc, i1QITa0qpm6hgLV7AUhX.GuU0qzERBY4, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 7, Nothing) = MsgBoxResult.Yes) Then
-                        o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables.Remove("PrgProgrammerHeader")
+                        DeviceDataSet.Tables.Remove("PrgProgrammerHeader")
                         Dim MyEnabler As Boolean
                         e6Zir00q5SUYc05bjEtu.HKB0qqLlROo(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ, MyEnabler)
                         lsZOjKFWOh6()
@@ -90,7 +90,7 @@ Partial Friend Class frmDeviceEditor
                     End If
                 End If
             ElseIf ((KernelCombo.SelectedIndex = 1) And Not (o3Gxkr0IjStCC3rjNF9N.Kr90Oyc5l0T(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ).NewKernel)) Then
-                If Not (o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables.Contains("PrgProgrammerHeader")) Then
+                If Not (DeviceDataSet.Tables.Contains("PrgProgrammerHeader")) Then
                     Dim myresultrefresh As MsgBoxResult
                     myresultrefresh = MsgBoxResult.Yes
                     ' When the combo is disabled the change did not come from the user, so no
@@ -122,9 +122,9 @@ Partial Friend Class frmDeviceEditor
                         Dim EcuNameString As String = ""
                         ' This takes the first non-empty EcuInfo from MemoryMap. If the table or
                         ' column is missing, or every value is empty, the header keeps "".
-                        If (o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables.Contains("MemoryMap")) Then
-                            If (o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables("MemoryMap").Columns.Contains("EcuInfo")) Then
-                                For Each MyRow As DataRow In o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables("MemoryMap").Rows
+                        If (DeviceDataSet.Tables.Contains("MemoryMap")) Then
+                            If (DeviceDataSet.Tables("MemoryMap").Columns.Contains("EcuInfo")) Then
+                                For Each MyRow As DataRow In DeviceDataSet.Tables("MemoryMap").Rows
                                     Dim MyStr As String = StringaNonNull(MyRow, "EcuInfo")
                                     If (MyStr <> "") Then
                                         EcuNameString = MyStr
@@ -139,7 +139,7 @@ Partial Friend Class frmDeviceEditor
                         ' The value read back is parsed with ValEsa, and 80 is subtracted. For
                         ' example, 85 gives a KernelID of 5. Convert.ToInt32 throws
                         ' OverflowException if the result is outside the Int32 range.
-                        Dim MyKernelID As Integer = Convert.ToInt32(CDec(ValEsa(u7m9xa00ThIPqItsxYvl.adV0G7loABA(o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5, u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.AskKernel_ScrPrg))) - 80)
+                        Dim MyKernelID As Integer = Convert.ToInt32(CDec(ValEsa(u7m9xa00ThIPqItsxYvl.adV0G7loABA(DeviceDataSet, u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.AskKernel_ScrPrg))) - 80)
 
                         ' Only results from 1 to 255 are stored. Anything else leaves the column
                         ' default of 0.
@@ -149,7 +149,7 @@ Partial Friend Class frmDeviceEditor
 
                         ' The header table is added to the dataset before the refresh calls below,
                         ' so they run with it present.
-                        o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables.Add(NewTableShow)
+                        DeviceDataSet.Tables.Add(NewTableShow)
                         Dim MyEnabler As Boolean
                         e6Zir00q5SUYc05bjEtu.HKB0qqLlROo(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ, MyEnabler)
                         lsZOjKFWOh6()
@@ -252,15 +252,15 @@ Partial Friend Class frmDeviceEditor
                 LayoutExtendedID_App.Visible = False
         End Select
 
-        If o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables("CommunicationLineSettings").Columns.Contains("Line") Then
+        If DeviceDataSet.Tables("CommunicationLineSettings").Columns.Contains("Line") Then
             ' The line and its applied bit rate are written, and the refresh calls run, only when
             ' the line actually changes. This method expects CommunicationLineSettings to have at
             ' least one row.
-            If (CStr(o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables("CommunicationLineSettings").Rows(0)("Line")) <> PysLine) Then
-                o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables("CommunicationLineSettings").Rows(0)("Line") = PysLine
+            If (CStr(DeviceDataSet.Tables("CommunicationLineSettings").Rows(0)("Line")) <> PysLine) Then
+                DeviceDataSet.Tables("CommunicationLineSettings").Rows(0)("Line") = PysLine
                 ' The applied bit rate is computed from the whole dataset after Line has been
                 ' updated, so it uses the new line.
-                o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables("CommunicationLineSettings").Rows(0)("Applied_BitRate") = yFI0UINsd8n.Applied_BitRate_Application_Calculation(o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5)
+                DeviceDataSet.Tables("CommunicationLineSettings").Rows(0)("Applied_BitRate") = yFI0UINsd8n.Applied_BitRate_Application_Calculation(DeviceDataSet)
                 Dim MyEn As Boolean
                 e6Zir00q5SUYc05bjEtu.HKB0qqLlROo(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ, MyEn)
                 u7m9xa00ThIPqItsxYvl.uOd00h3D3EK()
@@ -328,12 +328,12 @@ Partial Friend Class frmDeviceEditor
                 LayoutExtendedID_Kernel.Visible = False
         End Select
 
-        If o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables("CommunicationLineSettings").Columns.Contains("Line_Kernel") Then
-            If (CStr(o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables("CommunicationLineSettings").Rows(0)("Line_Kernel")) <> PysLine) Then
-                o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables("CommunicationLineSettings").Rows(0)("Line_Kernel") = PysLine
+        If DeviceDataSet.Tables("CommunicationLineSettings").Columns.Contains("Line_Kernel") Then
+            If (CStr(DeviceDataSet.Tables("CommunicationLineSettings").Rows(0)("Line_Kernel")) <> PysLine) Then
+                DeviceDataSet.Tables("CommunicationLineSettings").Rows(0)("Line_Kernel") = PysLine
                 ' The kernel bit rate is recomputed after Line_Kernel is written, so it uses the
                 ' new line.
-                o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables("CommunicationLineSettings").Rows(0)("Applied_BitRate_Kernel") = yFI0UINsd8n.Applied_BitRate_Kernel_Calculation(o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5)
+                DeviceDataSet.Tables("CommunicationLineSettings").Rows(0)("Applied_BitRate_Kernel") = yFI0UINsd8n.Applied_BitRate_Kernel_Calculation(DeviceDataSet)
                 Dim MyEn As Boolean
                 e6Zir00q5SUYc05bjEtu.HKB0qqLlROo(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ, MyEn)
                 u7m9xa00ThIPqItsxYvl.uOd00h3D3EK()
@@ -370,7 +370,7 @@ Partial Friend Class frmDeviceEditor
 
         ' This acts only when the stored flag differs from the selected frame format, so
         ' re-selecting the same format leaves the IDs unchanged.
-        If Not CBool(o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables("CAN_Id").Rows(0)("App_Extended_CAN_Id_Flag")) = ExtendedID Then
+        If Not CBool(DeviceDataSet.Tables("CAN_Id").Rows(0)("App_Extended_CAN_Id_Flag")) = ExtendedID Then
 
             If (ExtendedID) Then
                 IdArraytemp_u16 = {}
@@ -398,7 +398,7 @@ Partial Friend Class frmDeviceEditor
                         SuperDebugPrint(ex.Message)
                     End Try
                 Loop
-                o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables("CAN_Id").Rows(0)("App_Extended_CAN_Id_Flag") = ExtendedID
+                DeviceDataSet.Tables("CAN_Id").Rows(0)("App_Extended_CAN_Id_Flag") = ExtendedID
                 ' The 18 bits from the dialog are shifted above the 11 standard-ID bits, giving up
                 ' to a 29-bit extended ID. For example, 1 becomes 0x800, so a base of 0x7E0 turns
                 ' into 0xFE0. The maximum 0x3FFFF becomes 0x1FFFF800.
@@ -406,24 +406,24 @@ Partial Friend Class frmDeviceEditor
                 Dim OredValue As Integer
                 OredValue = CInt(ValTollerante_EsaDecSeparatori(CanIDBaseToEcu_App.Text, False)) Or IdBitConfigurator
                 CanIDBaseToEcu_App.Text = "0x" + Hex(OredValue)
-                u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5, u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.AskApp_BaseCanId_ECUtoPC_Offset, CanIDBaseToEcu_App.Text)
+                u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(DeviceDataSet, u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.AskApp_BaseCanId_ECUtoPC_Offset, CanIDBaseToEcu_App.Text)
                 ' The same upper bits are ORed into the PC-to-ECU ID, so both directions share one
                 ' extended prefix.
                 OredValue = CInt(ValTollerante_EsaDecSeparatori(CanIDBaseToPC_App.Text, False)) Or IdBitConfigurator
                 CanIDBaseToPC_App.Text = "0x" + Hex(OredValue)
-                u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5, u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.AskApp_BaseCanId_PCtoECU_Offset, CanIDBaseToPC_App.Text)
+                u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(DeviceDataSet, u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.AskApp_BaseCanId_PCtoECU_Offset, CanIDBaseToPC_App.Text)
             Else
-                o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables("CAN_Id").Rows(0)("App_Extended_CAN_Id_Flag") = ExtendedID
+                DeviceDataSet.Tables("CAN_Id").Rows(0)("App_Extended_CAN_Id_Flag") = ExtendedID
                 Dim NewBase As Integer
                 ' Going back to standard IDs keeps only the low 11 bits. For example, 0x1FFFFFE0
                 ' And &H7FF gives 0x7E0, so the extended part set earlier is dropped from both
                 ' IDs.
                 NewBase = CInt(ValTollerante_EsaDecSeparatori(CanIDBaseToEcu_App.Text, False)) And &H7FF
                 CanIDBaseToEcu_App.Text = "0x" + Hex(NewBase)
-                u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5, u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.AskApp_BaseCanId_ECUtoPC_Offset, CanIDBaseToEcu_App.Text)
+                u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(DeviceDataSet, u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.AskApp_BaseCanId_ECUtoPC_Offset, CanIDBaseToEcu_App.Text)
                 NewBase = CInt(ValTollerante_EsaDecSeparatori(CanIDBaseToPC_App.Text, False)) And &H7FF
                 CanIDBaseToPC_App.Text = "0x" + Hex(NewBase)
-                u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5, u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.AskApp_BaseCanId_PCtoECU_Offset, CanIDBaseToPC_App.Text)
+                u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(DeviceDataSet, u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.AskApp_BaseCanId_PCtoECU_Offset, CanIDBaseToPC_App.Text)
             End If
             Dim CanboolValueChanged As Boolean
 

@@ -33,7 +33,7 @@ Partial Friend Class frmDeviceEditor
         End If
         ' This block runs only when the selected format differs from the flag stored in the CAN_Id
         ' table, so reselecting the current format rewrites nothing.
-        If Not IsCanExtendedKerFrame = CBool(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables("CAN_Id").Rows(0)("Kernel_Extended_CAN_Id_Flag")) Then
+        If Not IsCanExtendedKerFrame = CBool(DeviceDataSet.Tables("CAN_Id").Rows(0)("Kernel_Extended_CAN_Id_Flag")) Then
             Dim AskBaseCanId_ECU_Kernel_String As String, AskBaseCanId_ECU_Kernel_String_Splitted() As String
             Dim AskBaseCanId_ECU_Kernel_Int, AskBaseCanId_ECU_App_Int, AskBaseCanId_Kernel_Int, AskBaseCanId_Extended_Int As Integer
             Dim IsValid As Boolean
@@ -43,28 +43,28 @@ Partial Friend Class frmDeviceEditor
                 AskBaseCanId_ECU_Kernel_Int = CInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori((AskBaseCanId_ECU_Kernel_String), False))
                 AskBaseCanId_ECU_App_Int = CInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_App.Text), False))
 
-                wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables("CAN_Id").Rows(0)("Kernel_Extended_CAN_Id_Flag") = IsCanExtendedKerFrame
+                DeviceDataSet.Tables("CAN_Id").Rows(0)("Kernel_Extended_CAN_Id_Flag") = IsCanExtendedKerFrame
                 AskBaseCanId_Extended_Int = CanIDEsaEstesoPossibile_Int << 11
 
                 AskBaseCanId_Kernel_Int = CInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_Kernel.Text), False)) Or AskBaseCanId_Extended_Int
                 ' Hex gives uppercase digits without leading zeros, so 2016 becomes 0x7E0.
                 CanIDBaseToEcu_Kernel.Text = "0x" & Hex(AskBaseCanId_Kernel_Int)
-                q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_ToECU, CanIDBaseToEcu_Kernel.Text)
+                q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(DeviceDataSet, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_ToECU, CanIDBaseToEcu_Kernel.Text)
 
                 AskBaseCanId_Kernel_Int = CInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToPC_Kernel.Text), False)) Or AskBaseCanId_Extended_Int
                 CanIDBaseToPC_Kernel.Text = "0x" & Hex(AskBaseCanId_Kernel_Int)
-                q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_FromECU, CanIDBaseToPC_Kernel.Text)
+                q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(DeviceDataSet, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_FromECU, CanIDBaseToPC_Kernel.Text)
             Else
-                wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5.Tables("CAN_Id").Rows(0)("Kernel_Extended_CAN_Id_Flag") = IsCanExtendedKerFrame
+                DeviceDataSet.Tables("CAN_Id").Rows(0)("Kernel_Extended_CAN_Id_Flag") = IsCanExtendedKerFrame
                 ' Switching to standard keeps only the low 11 bits. For example, 0x18DA10F1 And
                 ' &H7FF gives 0xF1, so the higher bits are dropped, not rejected.
                 Dim AskBaseCanId_Standard_Int As Integer = CInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_Kernel.Text), False)) And &H7FF
                 CanIDBaseToEcu_Kernel.Text = "0x" & Hex(AskBaseCanId_Standard_Int)
-                q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_ToECU, CanIDBaseToEcu_Kernel.Text)
+                q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(DeviceDataSet, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_ToECU, CanIDBaseToEcu_Kernel.Text)
 
                 AskBaseCanId_Standard_Int = CInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToPC_Kernel.Text), False)) And &H7FF
                 CanIDBaseToPC_Kernel.Text = "0x" & Hex(AskBaseCanId_Standard_Int)
-                q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_FromECU, CanIDBaseToPC_Kernel.Text)
+                q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(DeviceDataSet, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_FromECU, CanIDBaseToPC_Kernel.Text)
             End If
             dBvjLF0q4XkIe2doe28D.e6Zir00q5SUYc05bjEtu.HKB0qqLlROo(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ, IsValid)
             ' Shows AskBaseCANId_Kernel_IDEFI in decimal and then hex, for example 2016 (0x7E0).
@@ -87,7 +87,7 @@ Partial Friend Class frmDeviceEditor
     Public Sub btrOwbAmfCo()
         Dim kerLine As String
 
-        kerLine = ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.yFI0UINsd8n.GetLine_Kernel(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5)
+        kerLine = ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.yFI0UINsd8n.GetLine_Kernel(DeviceDataSet)
 
         ' Only the CAN and ETHERNET kernel lines let the user choose. Any other line disables the
         ' combo but keeps its current selection.
@@ -129,11 +129,11 @@ Partial Friend Class frmDeviceEditor
 
             ' The tooltip follows the stored App_Extended_CAN_Id_Flag, not the frame-format combo.
             If wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.Kr90Oyc5l0T(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ).App_Extended_CAN_Id_Flag = True Then
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_App, ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("ToolTip", "TXAPPCANEXTENDEDID", Nothing))
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_App, ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("ToolTip", "RXAPPCANEXTENDEDID", Nothing))
+                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_App, GetLangItem("ToolTip", "TXAPPCANEXTENDEDID", Nothing))
+                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_App, GetLangItem("ToolTip", "RXAPPCANEXTENDEDID", Nothing))
             Else
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_App, ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("ToolTip", "TXAPPCANID", Nothing))
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_App, ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("ToolTip", "RXAPPCANID", Nothing))
+                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_App, GetLangItem("ToolTip", "TXAPPCANID", Nothing))
+                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_App, GetLangItem("ToolTip", "RXAPPCANID", Nothing))
             End If
         ElseIf LineApp.SelectedIndex = 1 Then
 
@@ -147,8 +147,8 @@ Partial Friend Class frmDeviceEditor
                 BitRateApp.Items.RemoveAt(4)
             End If
 
-            XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_App, ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("ToolTip", "KLINEID", Nothing))
-            XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_App, ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("ToolTip", "KLINEID", Nothing))
+            XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_App, GetLangItem("ToolTip", "KLINEID", Nothing))
+            XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_App, GetLangItem("ToolTip", "KLINEID", Nothing))
         ElseIf LineApp.SelectedIndex = 2 Then
             Dim LISTP As New List(Of String)
 
@@ -167,11 +167,11 @@ Partial Friend Class frmDeviceEditor
             BitRateApp.SelectedIndex = BitRateApp.Items.Count - 1
 
             If wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.Kr90Oyc5l0T(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ).App_Extended_CAN_Id_Flag = True Then
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_App, ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("ToolTip", "TXAPPCANEXTENDEDID", Nothing))
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_App, ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("ToolTip", "RXAPPCANEXTENDEDID", Nothing))
+                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_App, GetLangItem("ToolTip", "TXAPPCANEXTENDEDID", Nothing))
+                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_App, GetLangItem("ToolTip", "RXAPPCANEXTENDEDID", Nothing))
             Else
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_App, ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("ToolTip", "TXAPPCANID", Nothing))
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_App, ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("ToolTip", "RXAPPCANID", Nothing))
+                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_App, GetLangItem("ToolTip", "TXAPPCANID", Nothing))
+                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_App, GetLangItem("ToolTip", "RXAPPCANID", Nothing))
             End If
         Else
 
@@ -198,11 +198,11 @@ Partial Friend Class frmDeviceEditor
             ' The tooltip follows the stored Kernel_Extended_CAN_Id_Flag, not the frame-format
             ' combo.
             If wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.Kr90Oyc5l0T(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ).Kernel_Extended_CAN_Id_Flag = True Then
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_Kernel, ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("ToolTip", "TXKERCANEXTENDEDID", Nothing))
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_Kernel, ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("ToolTip", "RXKERCANEXTENDEDID", Nothing))
+                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_Kernel, GetLangItem("ToolTip", "TXKERCANEXTENDEDID", Nothing))
+                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_Kernel, GetLangItem("ToolTip", "RXKERCANEXTENDEDID", Nothing))
             Else
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_Kernel, ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("ToolTip", "TXKERCANID", Nothing))
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_Kernel, ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("ToolTip", "RXKERCANID", Nothing))
+                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_Kernel, GetLangItem("ToolTip", "TXKERCANID", Nothing))
+                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_Kernel, GetLangItem("ToolTip", "RXKERCANID", Nothing))
             End If
         ElseIf LineKer.SelectedIndex = 1 Then
 
@@ -214,8 +214,8 @@ Partial Friend Class frmDeviceEditor
                 BitRateKer.Items.RemoveAt(4)
             End If
 
-            XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_Kernel, ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("ToolTip", "KLINEID", Nothing))
-            XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_Kernel, ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("ToolTip", "KLINEID", Nothing))
+            XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_Kernel, GetLangItem("ToolTip", "KLINEID", Nothing))
+            XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_Kernel, GetLangItem("ToolTip", "KLINEID", Nothing))
         ElseIf LineKer.SelectedIndex = 2 Then
             Dim LISTP As New List(Of String)
             If Not ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.cGW0UrTomEW Is Nothing Then
@@ -232,11 +232,11 @@ Partial Friend Class frmDeviceEditor
             BitRateKer.SelectedIndex = BitRateKer.Items.Count - 1
 
             If wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.Kr90Oyc5l0T(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ).Kernel_Extended_CAN_Id_Flag = True Then
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_Kernel, ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("ToolTip", "TXKERCANEXTENDEDID", Nothing))
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_Kernel, ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("ToolTip", "RXKERCANEXTENDEDID", Nothing))
+                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_Kernel, GetLangItem("ToolTip", "TXKERCANEXTENDEDID", Nothing))
+                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_Kernel, GetLangItem("ToolTip", "RXKERCANEXTENDEDID", Nothing))
             Else
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_Kernel, ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("ToolTip", "TXKERCANID", Nothing))
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_Kernel, ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ibl0mWbKHUw("ToolTip", "RXKERCANID", Nothing))
+                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_Kernel, GetLangItem("ToolTip", "TXKERCANID", Nothing))
+                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_Kernel, GetLangItem("ToolTip", "RXKERCANID", Nothing))
             End If
         End If
 
@@ -251,7 +251,7 @@ Partial Friend Class frmDeviceEditor
     Public Sub k4BOwRbchvv(Optional ByVal e As Boolean = True)
         Dim CanIDBaseToEcu_Kernel_BaseId_Int As Integer
         ' On lines other than CAN, ETHERNET and K-LINE, both colours stay as they were.
-        Select Case ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.yFI0UINsd8n.GetLine_Kernel(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5)
+        Select Case ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.yFI0UINsd8n.GetLine_Kernel(DeviceDataSet)
             Case "CAN", "ETHERNET"
                 Dim CanIDBaseToEcu_Kernel_IdxByteOthers As Integer
                 Dim CanIDEsaEstesoPossibile_Int As Integer
@@ -260,7 +260,7 @@ Partial Friend Class frmDeviceEditor
 
                 ' Blue text marks a value that differs from the stored one. Parsed numbers are
                 ' compared, not the raw strings.
-                If CalneZa.StringModule.ValTollerante_EsaDecSeparatori(q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.adV0G7loABA(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_ToECU), False) <> CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_Kernel.Text), False) Then
+                If CalneZa.StringModule.ValTollerante_EsaDecSeparatori(q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.adV0G7loABA(DeviceDataSet, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_ToECU), False) <> CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_Kernel.Text), False) Then
                     CanIDBaseToEcu_Kernel.ForeColor = Drawing.Color.Blue
                 Else
                     CanIDBaseToEcu_Kernel.ForeColor = Drawing.Color.Black
@@ -297,7 +297,7 @@ Partial Friend Class frmDeviceEditor
 
                             If IsVal Then
 
-                                Select Case ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.yFI0UINsd8n.GetLine_Kernel(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5)
+                                Select Case ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.yFI0UINsd8n.GetLine_Kernel(DeviceDataSet)
                                     Case "CAN"
                                         ' And binds tighter than Or in Visual Basic, so an
                                         ' extended ID (width 29) passes here whatever its base.
@@ -340,7 +340,7 @@ Partial Friend Class frmDeviceEditor
                 End If
             Case "K-LINE"
 
-                If CalneZa.StringModule.ValTollerante_EsaDecSeparatori(q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.adV0G7loABA(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.QEX0OltXMx5, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_ToECU), False) <> CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_Kernel.Text), False) Then
+                If CalneZa.StringModule.ValTollerante_EsaDecSeparatori(q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.adV0G7loABA(DeviceDataSet, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_ToECU), False) <> CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_Kernel.Text), False) Then
                     CanIDBaseToEcu_Kernel.ForeColor = Drawing.Color.Blue
                 Else
                     CanIDBaseToEcu_Kernel.ForeColor = Drawing.Color.Black

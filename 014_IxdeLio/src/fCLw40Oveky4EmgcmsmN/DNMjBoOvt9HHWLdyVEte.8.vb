@@ -332,7 +332,7 @@ Namespace fCLw40Oveky4EmgcmsmN
                     SetHasDBChangedForEnabledApply(True)
                     ' The grid is rebuilt from the table so that its indexes match the table rows
                     ' again after the removal.
-                    DeviceEditorForm.IDGrid.Rows.Clear()
+                    Me.IDGrid.Rows.Clear()
 
                     Dim i1 As Integer
                     Dim i2 As Integer
@@ -341,12 +341,12 @@ Namespace fCLw40Oveky4EmgcmsmN
                         ' even. For example, 0x640 (1600) gives 200 (0xC8), and 1604 gives 200.5,
                         ' which becomes 200.
                         i1 = ValTollerante_EsaDecSeparatori(row.Item("ToEcu_App_CAN_Id"), False) / 8
-                        i2 = DeviceEditorForm.IDGrid.Rows.Add(1)
-                        DeviceEditorForm.IDGrid.Rows(i2).Cells("APP_EFI_ID").Value = i1 & " (" & "0x" & Hex(i1) & ")"
-                        DeviceEditorForm.IDGrid.Rows(i2).Cells("APP_PC_ECU").Value = row.Item("ToEcu_App_CAN_Id")
-                        DeviceEditorForm.IDGrid.Rows(i2).Cells("APP_ECU_PC").Value = row.Item("App_CAN_Id")
-                        DeviceEditorForm.IDGrid.Rows(i2).Cells("KER_PC_ECU").Value = row.Item("ToEcu_Kernel_CAN_Id")
-                        DeviceEditorForm.IDGrid.Rows(i2).Cells("KER_ECU_PC").Value = row.Item("Kernel_CAN_Id")
+                        i2 = Me.IDGrid.Rows.Add(1)
+                        Me.IDGrid.Rows(i2).Cells("APP_EFI_ID").Value = i1 & " (" & "0x" & Hex(i1) & ")"
+                        Me.IDGrid.Rows(i2).Cells("APP_PC_ECU").Value = row.Item("ToEcu_App_CAN_Id")
+                        Me.IDGrid.Rows(i2).Cells("APP_ECU_PC").Value = row.Item("App_CAN_Id")
+                        Me.IDGrid.Rows(i2).Cells("KER_PC_ECU").Value = row.Item("ToEcu_Kernel_CAN_Id")
+                        Me.IDGrid.Rows(i2).Cells("KER_ECU_PC").Value = row.Item("Kernel_CAN_Id")
 
                     Next
                     RemoveID.Enabled = IDGrid.Rows.Count > 0

@@ -38,7 +38,7 @@ Partial Friend Class frmDeviceEditor
         Dim ElfDate As Date
 
         ' Set first, before any loading routine below runs.
-        DeviceEditorForm = Me
+        Me = Me
 
         ' Double buffering with painting only in WM_PAINT reduces flicker while many controls are
         ' filled.
@@ -81,7 +81,7 @@ Partial Friend Class frmDeviceEditor
         ' Pending row states are cleared before any load-time correction. From here on, HasChanges
         ' reports only what the name and version checks, the setting loaders and validation
         ' change, and that decides whether saving is offered.
-        DeviceDS.AcceptChanges()
+        DeviceDataSet.AcceptChanges()
 
         AziendaDeviceModified(False)
 
@@ -100,16 +100,16 @@ Partial Friend Class frmDeviceEditor
         '*****DEVICE EDITOR****'
         '****CONTROLLO NOME DEVICE*****'
 
-        If DeviceDS.DataSetName <> DeviceDbManager.GetDevice_BaseNameFromDeviceDatabaseIndex(IndexDevice) Then
+        If DeviceDataSet.DataSetName <> DeviceDbManager.GetDevice_BaseNameFromDeviceDatabaseIndex(IndexDevice) Then
             ' Message 38 receives the stored name first and the database name second. The stored
             ' name is then overwritten, and the change is flagged so it is saved.
             Dim ss(1) As String
-            ss(0) = DeviceDS.DataSetName
+            ss(0) = DeviceDataSet.DataSetName
             ss(1) = DeviceDbManager.GetDevice_BaseNameFromDeviceDatabaseIndex(IndexDevice)
 
             CommonUtilityModule.MessageBox(MessageTable, MessageTableName, CurrentLanguage, MsgBoxStyle.OkOnly, 38, ss)
             ' The name from the database index always wins over the name stored in the file.
-            DeviceDS.DataSetName = DeviceDbManager.GetDevice_BaseNameFromDeviceDatabaseIndex(IndexDevice)
+            DeviceDataSet.DataSetName = DeviceDbManager.GetDevice_BaseNameFromDeviceDatabaseIndex(IndexDevice)
             AziendaDeviceModified(True)
             FixedInternalNameModified = True
             DataModification &= vbNewLine & "fixed internal name"
@@ -123,10 +123,10 @@ Partial Friend Class frmDeviceEditor
             ' Runs only when the stored database version is older than
             ' DeviceDatabaseEvolutionVersion. All four parts are written to row 0 of "Version", so
             ' that table must have at least one row.
-            DeviceDS.Tables("Version").Rows(0).Item("Major") = BriraLix.DeviceDatabaseEvolutionVersion.Major
-            DeviceDS.Tables("Version").Rows(0).Item("Minor") = BriraLix.DeviceDatabaseEvolutionVersion.Minor
-            DeviceDS.Tables("Version").Rows(0).Item("Build") = BriraLix.DeviceDatabaseEvolutionVersion.Build
-            DeviceDS.Tables("Version").Rows(0).Item("Revision") = BriraLix.DeviceDatabaseEvolutionVersion.Revision
+            DeviceDataSet.Tables("Version").Rows(0).Item("Major") = BriraLix.DeviceDatabaseEvolutionVersion.Major
+            DeviceDataSet.Tables("Version").Rows(0).Item("Minor") = BriraLix.DeviceDatabaseEvolutionVersion.Minor
+            DeviceDataSet.Tables("Version").Rows(0).Item("Build") = BriraLix.DeviceDatabaseEvolutionVersion.Build
+            DeviceDataSet.Tables("Version").Rows(0).Item("Revision") = BriraLix.DeviceDatabaseEvolutionVersion.Revision
             AziendaDeviceModified(True)
             FixedInternalNameModified = True
             DataModification &= vbNewLine & "Version"
@@ -155,18 +155,18 @@ Partial Friend Class frmDeviceEditor
         SetGraphParameters(Me)
 
         ' Appended after the name check, so the title shows the corrected name.
-        Text = Text & " " & DeviceDS.DataSetName
+        Text = Text & " " & DeviceDataSet.DataSetName
 
         Select_TabPage_0_Signal = True
 
         ' Without a VirtualChannels table the tab is removed. Its caption is still set below,
         ' which only touches the control.
-        If DeviceDS.Tables.Contains("VirtualChannels") = False Then
+        If DeviceDataSet.Tables.Contains("VirtualChannels") = False Then
             MainTabs.TabPages.RemoveByKey("TabPageVirtualChannels")
         End If
 
         ' Set from the Channels table's columns, not from its data.
-        If DeviceDS.Tables("Channels").Columns.Contains("ASAPName") = True Then
+        If DeviceDataSet.Tables("Channels").Columns.Contains("ASAPName") = True Then
             ChannelsHaveASAPName = True
 
         Else
@@ -312,10 +312,10 @@ Partial Friend Class frmDeviceEditor
         ' Hex gives uppercase digits with no prefix. For example, 2016 is shown as "2016 (0x7E0)".
         CanAdrBox.Text = Trim(Str(PCtoECU_extID)) + " (0x" + Hex(PCtoECU_extID) + ")"
 
-        CanIDBaseToPC_App.Text = CanbaseECTIDEFI(DeviceDS, CanBaseIdKind.VIRT3)
-        CanIDBaseToPC_Kernel.Text = CanbaseECTIDEFI(DeviceDS, CanBaseIdKind.VIRT4)
-        CanIDBaseToEcu_App.Text = CanbaseECTIDEFI(DeviceDS, CanBaseIdKind.VIRT1)
-        CanIDBaseToEcu_Kernel.Text = CanbaseECTIDEFI(DeviceDS, CanBaseIdKind.VIRT2)
+        CanIDBaseToPC_App.Text = CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT3)
+        CanIDBaseToPC_Kernel.Text = CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT4)
+        CanIDBaseToEcu_App.Text = CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT1)
+        CanIDBaseToEcu_Kernel.Text = CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT2)
         GestionePannelloFSP(False)
         GestionePannelloCalTables(False)
         GestionePannelliEssence(False)
@@ -340,7 +340,7 @@ Partial Friend Class frmDeviceEditor
         Dim ModifSett As Boolean = False
         ' The line names returned in ECU_i0 and ECU_i1 drive the label and list choices below.
         ' ApplicativoBitrate and KernelBitrate are matched against the bitrate lists further down.
-        DeviceDbManager.Carica_BitRate(DeviceDS, ApplicativoBitrate, KernelBitrate, DeviceRowIndex, ECU_i0, ECU_i1, PcToEcuMsgID, EcuToPcMsgID, ModifSett)
+        DeviceDbManager.Carica_BitRate(DeviceDataSet, ApplicativoBitrate, KernelBitrate, DeviceRowIndex, ECU_i0, ECU_i1, PcToEcuMsgID, EcuToPcMsgID, ModifSett)
         If ModifSett = True Then
             AziendaDeviceModified(True)
             FixedInternalNameModified = True
@@ -595,7 +595,7 @@ Partial Friend Class frmDeviceEditor
 
         ' The two byte-order boxes are always set opposite to each other, from MC_LSBMSB in row 0
         ' of Microchip.
-        LSBMSB.Checked = DeviceDS.Tables("Microchip").Rows(0).Item("MC_LSBMSB")
+        LSBMSB.Checked = DeviceDataSet.Tables("Microchip").Rows(0).Item("MC_LSBMSB")
         MSBLSB.Checked = Not LSBMSB.Checked
 
         ControlloDatiTabPageELF = False
@@ -604,7 +604,7 @@ Partial Friend Class frmDeviceEditor
             ' ControlloDatiTabPageELF becomes True only when UseElf is set and the ELF file named
             ' in row 0 of ELFData exists on disk. It alone decides whether validation can be
             ' offered below.
-            If File.Exists(Elf_Name(StringModule.StringaNonNull(DeviceDS.Tables("ELFData").Rows(0), "ELFName"))) = True Then
+            If File.Exists(Elf_Name(StringModule.StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName"))) = True Then
                 ControlloDatiTabPageELF = True
             End If
         End If
@@ -684,7 +684,7 @@ Partial Friend Class frmDeviceEditor
             ' missing.
             If AutomaticValidation = True Then
                 If ValidationMessageEnabled = True Then
-                    CommonUtilityModule.MessageBox(MessageTable, MessageTableName, CurrentLanguage, MsgBoxStyle.OkOnly, 64, New String() {Elf_Name(StringModule.StringaNonNull(DeviceDS.Tables("ELFData").Rows(0), "ELFName"))})
+                    CommonUtilityModule.MessageBox(MessageTable, MessageTableName, CurrentLanguage, MsgBoxStyle.OkOnly, 64, New String() {Elf_Name(StringModule.StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName"))})
                 End If
             End If
 
@@ -693,7 +693,7 @@ Partial Friend Class frmDeviceEditor
                 Dim risp As MsgBoxResult
                 ' Devices whose ELFData row asks for automatic validation are validated without a
                 ' prompt. Otherwise message 20 asks first.
-                If Not CBool(DeviceDS.Tables("ELFData").Rows(0).Item("AutomaticValidation")) Then
+                If Not CBool(DeviceDataSet.Tables("ELFData").Rows(0).Item("AutomaticValidation")) Then
                     risp = CommonUtilityModule.MessageBox(MessageTable, MessageTableName, CurrentLanguage, MsgBoxStyle.YesNo, 20, {""})
                 Else
                     risp = MsgBoxResult.Yes
@@ -704,7 +704,7 @@ Partial Friend Class frmDeviceEditor
                     'Funzione Validazione'
                     str = Validating_newversion(ElfDate)
                     ' Pending changes here include both DataSet edits and HasPendingModifications.
-                    Dim ChangesPending As Boolean = DeviceDS.HasChanges Or HasPendingModifications()
+                    Dim ChangesPending As Boolean = DeviceDataSet.HasChanges Or HasPendingModifications()
                     'aggiunto il 15/01/2011
                     'aggiunta esclusivamente per eseguire la validazione dei dati aggiunti o modificati
                     'riguardanti i checksum, visto che comunque non e' prevista alcuna modifica lato ecu
@@ -713,21 +713,21 @@ Partial Friend Class frmDeviceEditor
                     ' no pending changes before validation but has some afterwards was changed by
                     ' validation itself. Only that case shows message 43 and flags the internal
                     ' data as fixed.
-                    Dim DeviceHasChanged As Boolean = DeviceDS.HasChanges Or HasPendingModifications()
+                    Dim DeviceHasChanged As Boolean = DeviceDataSet.HasChanges Or HasPendingModifications()
                     If ValidazioneNecessaria = True Then
                         LogEvent("caricamento - validazione 0", False)
                         ValidationOk(str, False, False, "", False, True)
                         LogEvent("caricamento - validazione 1", False)
                     End If
                     ' Message 43 is shown only when validation itself introduced the changes.
-                    If Not DeviceHasChanged And (DeviceDS.HasChanges Or HasPendingModifications()) Then
+                    If Not DeviceHasChanged And (DeviceDataSet.HasChanges Or HasPendingModifications()) Then
                         Dim ss(-1) As String
                         CommonUtilityModule.MessageBox(MessageTable, MessageTableName, CurrentLanguage, MsgBoxStyle.OkOnly, 43, ss)
                         FixedInternalNameModified = True
                     End If
                     ' Save is offered only when load-time corrections or validation left something
                     ' to save.
-                    If DeviceDS.HasChanges Or HasPendingModifications() Then
+                    If DeviceDataSet.HasChanges Or HasPendingModifications() Then
                         'abilita o meno la possibilita' di salvare il device
                         MakeSaveButtonsAvailable(False)
                     End If
@@ -741,7 +741,7 @@ Partial Friend Class frmDeviceEditor
                     ClearFSPGrid()
                     Check_enable_dimension(UseElf)
                     RefreshMapItems()
-                    If DeviceDS.HasChanges Or HasPendingModifications() Then
+                    If DeviceDataSet.HasChanges Or HasPendingModifications() Then
 
                         'abilita o meno la possibilita' di salvare il device
                         MakeSaveButtonsAvailable(False)
@@ -753,7 +753,7 @@ Partial Friend Class frmDeviceEditor
                 ' Validation cannot run, and message 32 is shown only if the device requires
                 ' automatic validation.
                 EnableAutomaticValidation = False
-                If CBool(DeviceDS.Tables("ELFData").Rows(0).Item("AutomaticValidation")) Then
+                If CBool(DeviceDataSet.Tables("ELFData").Rows(0).Item("AutomaticValidation")) Then
                     'inserimento tasti traduzioni'
                     Dim ss(0) As String
                     ss(0) = ""
@@ -764,7 +764,7 @@ Partial Friend Class frmDeviceEditor
                 ClearFSPGrid()
                 Check_enable_dimension(UseElf)
                 RefreshMapItems()
-                If DeviceDS.HasChanges Or HasPendingModifications() Then
+                If DeviceDataSet.HasChanges Or HasPendingModifications() Then
 
                     'abilita o meno la possibilita' di salvare il device
                     MakeSaveButtonsAvailable(False)
@@ -774,11 +774,11 @@ Partial Friend Class frmDeviceEditor
 
             ' The first box shows the flag stored in ELFData. The second shows whether automatic
             ' validation is active in this session.
-            AutomaticValidationIsRequiredByUser.Checked = DeviceDS.Tables("ELFData").Rows(0).Item("AutomaticValidation")
+            AutomaticValidationIsRequiredByUser.Checked = DeviceDataSet.Tables("ELFData").Rows(0).Item("AutomaticValidation")
             AutomaticValidationIsEnabled.Checked = EnableAutomaticValidation
         Else
             ' Without ELF use no validation runs, and save depends only on load-time corrections.
-            If DeviceDS.HasChanges Or HasPendingModifications() Then
+            If DeviceDataSet.HasChanges Or HasPendingModifications() Then
 
                 'abilita o meno la possibilita' di salvare il device
                 MakeSaveButtonsAvailable(False)
