@@ -243,7 +243,7 @@ Partial Friend Class frmDeviceEditor
                         lang1 = 0
                     End If
                     ' DefaultButton2 makes No the default answer.
-                    mb_res = MsgBoxLingua(frmDeviceEditor_language_table, frmDeviceEditor_messages_table, frmDeviceEditor_language_col, _
+                    mb_res = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, _
                                           MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 190, _
                                           {Number_of_changed_records.ToString, _
                                            LanguageNames(lang1), _

@@ -89,7 +89,7 @@ Partial Public Class ChannelsControl
 
                 ' Cancel aborts before anything is changed. No imports every channel without the
                 ' ELF check, and Yes loads the ELF for the check.
-                Select Case Utility.myMsgBox(MessageResources.Owner, MessageResources.Language, UserSettings.GuU, MsgBoxStyle.YesNoCancel, 57, strArray2)
+                Select Case Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNoCancel, 57, strArray2)
                     Case MsgBoxResult.Cancel
                         Return
                     Case MsgBoxResult.No
@@ -130,7 +130,7 @@ Partial Public Class ChannelsControl
                 Array2(0) = ELFHrex
                 ' When the ELF file is not found, No aborts the import and Yes imports without the
                 ' ELF check.
-                If Utility.myMsgBox(MessageResources.Owner, MessageResources.Language, UserSettings.GuU, MsgBoxStyle.YesNo, 41, Array2) = MsgBoxResult.No Then Return
+                If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 41, Array2) = MsgBoxResult.No Then Return
                 elfEnable = False
             End If
         Else
@@ -450,7 +450,7 @@ Partial Public Class ChannelsControl
         ' The message receives the count as text, for example "3".
         A(0) = Trim(Str(intra))
         A(1) = ""
-        Utility.myMsgBox(MessageResources.Owner, MessageResources.Language, UserSettings.GuU, MsgBoxStyle.OkOnly, 59, A)
+        Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 59, A)
         MyApp.ChannelAddButton.Enabled = True
     End Sub
 

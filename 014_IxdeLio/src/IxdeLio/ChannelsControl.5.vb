@@ -105,12 +105,12 @@ Partial Public Class ChannelsControl
     Msg &= vbCrLf
 
     If DeviceReportRiscalato.Count = 0 Then
-      MostraMessaggio(LinguaMessaggi, FileMessaggi, ProprietarioMessaggi, MsgBoxStyle.OkOnly, 151, Title)
+      Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 151, Title)
     Else
       ReDim Title(0)
       ' Message 150 receives the number of channels to rescale as its parameter.
       Title(0) = DeviceReportRiscalato.Count
-      If MostraMessaggio(LinguaMessaggi, FileMessaggi, ProprietarioMessaggi, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 150, Title) = MsgBoxResult.Yes Then
+      If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 150, Title) = MsgBoxResult.Yes Then
 
         ' ImpostaCaricamentoInCorso returns the previous state, so that state can be restored
         ' afterwards instead of the flag being forced off. The grid is hidden while the rows
@@ -232,7 +232,7 @@ Partial Public Class ChannelsControl
     Dim ColIndex As Integer = e.ColumnIndex
     Dim ColName As String = CHANNELS_ALL.Columns(ColIndex).DataPropertyName
     Dim Title As String() = {CHANNELS_ALL.Columns(ColIndex).HeaderText}
-    Dim Rispo As MsgBoxResult = MostraMessaggio(LinguaMessaggi, FileMessaggi, ProprietarioMessaggi, MsgBoxStyle.YesNo, 5, Title)
+    Dim Rispo As MsgBoxResult = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 5, Title)
     If Rispo = MsgBoxResult.No Then Exit Sub
     FRM_MAIN.Enabled = False
     ' The sort works on a copy. The live table is cleared only after the copy is sorted and

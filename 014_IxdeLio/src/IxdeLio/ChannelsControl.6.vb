@@ -61,7 +61,7 @@ Partial Public Class ChannelsControl
         ' and Cancel clears the pending-edit flag and leaves.
         Do
             InputStringsToPass = New String() {}
-            InputValue = InputBox_Common(MessagesDatabase, CurrentLanguage, DeviceEditorMessages, 1, InputStringsToPass, "1", "0123456789", IsCanceled, False)
+            InputValue = InputBox_Common(MessagesDatabase, SharedVars.Extern_LinguaSel, DeviceEditorMessages, 1, InputStringsToPass, "1", "0123456789", IsCanceled, False)
             If IsCanceled Then
                 DB.GetDBO.ModificheNonConfermate = False
                 Return
@@ -130,7 +130,7 @@ Partial Public Class ChannelsControl
                 If ChannelsNavigator.IndiceRecordCanaleCorrenteBase0 <> DB.GetDBO.dbDefaultDirectory.Tables("Channels").Rows.Count - 1 Then
 
                     Dim MessageStrings() As String = {""}
-                    CustomMessageBox(MessagesDatabase, CurrentLanguage, DeviceEditorMessages, MsgBoxStyle.OkOnly, 29, MessageStrings)
+                    Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 29, MessageStrings)
                     Return
 
                 End If
@@ -177,7 +177,7 @@ Partial Public Class ChannelsControl
                 InputStringsToPass(0) = CStr(lista.Count)
 
                 ' Message 3 gets the number of distinct rows, and No is the default button.
-                If CustomMessageBox(MessagesDatabase, CurrentLanguage, DeviceEditorMessages, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 3, InputStringsToPass) = MsgBoxResult.Yes Then
+                If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 3, InputStringsToPass) = MsgBoxResult.Yes Then
                     lista.Sort()
 
                     ' Deleted rows drop out of the grid's view, so deleting from the highest index

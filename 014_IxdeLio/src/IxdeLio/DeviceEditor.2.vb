@@ -57,10 +57,10 @@ Partial Friend Class frmDeviceEditor
             ' Nothing changes when the base has more than one child. The message only offers OK in
             ' that case.
             If DeviceDb.GetDevice_ChildrenCount(s) > 1 Then
-                ShowLocalizedMessage(MessageKeys.AttentionMessageTitle, MessageKeys.MatchDbLibrary, EditorState.MessageLabel, MsgBoxStyle.OkOnly, 55, Nothing)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 55, Nothing)
 
             Else
-                If ShowLocalizedMessage(MessageKeys.AttentionMessageTitle, MessageKeys.MatchDbLibrary, EditorState.MessageLabel, MsgBoxStyle.YesNo, 54, Nothing) = MsgBoxResult.Yes Then
+                If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 54, Nothing) = MsgBoxResult.Yes Then
                     ac = New BarForm("")
                     ac.Show()
                     ac.Refresh()

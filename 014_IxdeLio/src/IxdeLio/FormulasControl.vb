@@ -63,7 +63,7 @@ Public Class FormulasControl
                 ' A True result is taken as a name clash: message 11 is shown and nothing is
                 ' changed.
                 If CaricaPaginaRicerca("CalibrationFormulas", fr, new_nome_Formula, cur_nome_Formula) Then
-                    MostraMessaggio(FILE_LINGUA, SECTIONFORM, LINGUA_CORRENTE, MsgBoxStyle.OkOnly, 11, {""})
+                    Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 11, {""})
                     Cursor.Current = cur
                     In_SUBMIT_FormulaID = False
                     Formulas_Navigator_text.Enabled = Not In_SUBMIT_FormulaID
@@ -167,7 +167,7 @@ Public Class FormulasControl
                     appo_str_arr(i) = listaReferenze(i).FACTORY_NAME
                 Next
                 strcan = Join(appo_str_arr, " ")
-                MostraMessaggio(FILE_LINGUA, SECTIONFORM, LINGUA_CORRENTE, MsgBoxStyle.OkOnly, 13, {vbCrLf & strcan})
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 13, {vbCrLf & strcan})
             Else
                 ' DataRow.Delete removes a row that was added and never accepted. Any other row is
                 ' only marked Deleted until changes are accepted.
@@ -337,7 +337,7 @@ Public Class FormulasControl
             If nome_Formula = "" Then Exit Sub
             Dim filtro_ric As String = "ID='" & nome_Formula & "'"
             If CaricaPaginaRicerca("CalibrationFormulas", filtro_ric, nome_Formula, "") Then
-                MostraMessaggio(FILE_LINGUA, SECTIONFORM, LINGUA_CORRENTE, MsgBoxStyle.OkOnly, 11, {""})
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 11, {""})
             Else
                 Exit Do
             End If

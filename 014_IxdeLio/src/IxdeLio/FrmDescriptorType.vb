@@ -51,7 +51,7 @@ Public Class FrmDescriptorType
 
         OK_Button.Enabled = (DescList.Items.Count > 0)
         If (DescList.Items.Count = 0) Then
-            ToolTip1.SetToolTip(DescList, LINGUE.GetTestoLingua(Name, "TXT1", Nothing))
+            ToolTip1.SetToolTip(DescList, GetLangItem(Name, "TXT1", Nothing))
         End If
     End Sub
 

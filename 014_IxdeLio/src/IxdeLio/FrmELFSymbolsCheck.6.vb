@@ -132,7 +132,7 @@ Partial Public Class FrmELFSymbolsCheck
 
         If CurrentTableGrid.SelectedRows.Count = 0 Then
             Dim ParametriVuoti() As String = {""}
-            MessageModule.ShowMessage(ResourcesModule.MessagesFile, ResourcesModule.MessagesSection, DataModule.LanguageCode, MsgBoxStyle.OkOnly, 14, ParametriVuoti)
+            Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 14, ParametriVuoti)
         Else
             Dim Parametri() As String = {""}
             Dim RigheDaEliminare As New List(Of DataGridViewRow)
@@ -152,11 +152,11 @@ Partial Public Class FrmELFSymbolsCheck
                 ReDim Parametri(0)
                 ' Message 94 receives all refused names as one comma-separated parameter.
                 Parametri(0) = Join(NomiProtetti.ToArray(), ", ")
-                MessageModule.ShowMessage(ResourcesModule.MessagesFile, ResourcesModule.MessagesSection, DataModule.LanguageCode, MsgBoxStyle.OkOnly, 94, Parametri)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 94, Parametri)
             End If
             If RigheDaEliminare.Count = 0 Then
                 Parametri = New String() {}
-                MessageModule.ShowMessage(ResourcesModule.MessagesFile, ResourcesModule.MessagesSection, DataModule.LanguageCode, MsgBoxStyle.OkOnly, 95, Parametri)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 95, Parametri)
                 ' Nothing is left to delete, so the method returns before the final grid refresh
                 ' and selection restore.
                 Exit Sub
@@ -164,7 +164,7 @@ Partial Public Class FrmELFSymbolsCheck
             ReDim Parametri(0)
             Parametri(0) = CStr(RigheDaEliminare.Count)
             ' DefaultButton2 makes No the default answer, so pressing Enter does not delete.
-            If MessageModule.ShowMessage(ResourcesModule.MessagesFile, ResourcesModule.MessagesSection, DataModule.LanguageCode, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 3, Parametri) = MsgBoxResult.Yes Then
+            If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 3, Parametri) = MsgBoxResult.Yes Then
                 MessageModule.WriteLog("eliminazione - inizio", True)
                 Me.Refresh()
                 System.Windows.Forms.Cursor.Current = Cursors.WaitCursor

@@ -32,7 +32,7 @@ Partial Public Class FrmELFSymbolsCheck
         AddHandler RICERCATO.Control.PreviewKeyDown, AddressOf MdlELFSymbols.SearchText_PreviewKeyDown
         RICERCATO.ToolTipText = MdlELFSymbols.SearchToolTipText
         _arrayIndexes = New Integer(0) {}
-        RicercatoIcon.ToolTipText = MLHH(Me.Name, "SearchText", Nothing)
+        RicercatoIcon.ToolTipText = GetLangItem(Me.Name, "SearchText", Nothing)
         _lfn = New List(Of String)
         ' FactoryName values are copied once at construction. Rows added later are not in _lfn.
         For m As Integer = 0 To MdlELF.CurrentTable.Rows.Count - 1
@@ -68,12 +68,12 @@ Partial Public Class FrmELFSymbolsCheck
             ' Regexp mode shows only the complete list. The structured tab exists only in prefix
             ' mode.
             ListsTabControl.TabPages.Clear()
-            ListsTabControl.TabPages.Add("Completa", MLHH("frmELFSymbolsCheck", "TAB1", Nothing))
+            ListsTabControl.TabPages.Add("Completa", GetLangItem("frmELFSymbolsCheck", "TAB1", Nothing))
             ListsTabControl.TabPages(0).Controls.Add(ListaComplessainVB6)
             ListaComplessainVB6.Dock = DockStyle.Fill
             AggiornaUIDaDatabase(True)
             _changingSearchMode = False
-            GetToolTip().SetToolTip(NewName, MLHH("ToolTip", "REGULAREXPRESSION", Nothing))
+            GetToolTip().SetToolTip(NewName, GetLangItem("ToolTip", "REGULAREXPRESSION", Nothing))
         End If
     End Sub
     Private Sub SearchModePrefix_CheckedChanged(sender As Object, e As EventArgs) Handles SearchModePrefix.CheckedChanged
@@ -82,8 +82,8 @@ Partial Public Class FrmELFSymbolsCheck
             ' Prefix mode is entered from regexp mode, which has a single page.
             ListsTabControl.TabPages(0).Controls.Clear()
             ListsTabControl.TabPages.Clear()
-            ListsTabControl.TabPages.Add("Strutturata", MLHH("frmELFSymbolsCheck", "TAB0", Nothing))
-            ListsTabControl.TabPages.Add("Completa", MLHH("frmELFSymbolsCheck", "TAB1", Nothing))
+            ListsTabControl.TabPages.Add("Strutturata", GetLangItem("frmELFSymbolsCheck", "TAB0", Nothing))
+            ListsTabControl.TabPages.Add("Completa", GetLangItem("frmELFSymbolsCheck", "TAB1", Nothing))
             ' The structured list goes on page 0 and the complete list on page 1. The visibility
             ' checks below rely on the "Strutturata" tab name.
             ListsTabControl.TabPages(0).Controls.Add(ListaStrutturatainVB6)
@@ -92,7 +92,7 @@ Partial Public Class FrmELFSymbolsCheck
             ListaComplessainVB6.Dock = DockStyle.Fill
             AggiornaUIDaDatabase(True)
             _changingSearchMode = False
-            GetToolTip().SetToolTip(NewName, MLHH("ToolTip", "PREFIX", Nothing))
+            GetToolTip().SetToolTip(NewName, GetLangItem("ToolTip", "PREFIX", Nothing))
         End If
     End Sub
 #End Region

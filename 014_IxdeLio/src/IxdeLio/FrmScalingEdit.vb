@@ -637,8 +637,8 @@ Public Class FrmScalingEdit
         MinMaxIngCalcolato(ConvCheck, ByteNum, 0, Signed, PuntoLs,
                            EngValMinPreview, EngValMaxPreview, BinMin, BinMax)
 
-        LabeldBMin.Text = ModuloGenerale.GetML("frmScalingEdit", "LABEL_MIN", Nothing)
-        LabeldBMax.Text = ModuloGenerale.GetML("frmScalingEdit", "LABEL_MAX", Nothing)
+        LabeldBMin.Text = GetLangItem("frmScalingEdit", "LABEL_MIN", Nothing)
+        LabeldBMax.Text = GetLangItem("frmScalingEdit", "LABEL_MAX", Nothing)
         ' Str puts a leading space before non-negative numbers; Trim removes it.
         xdmin.Text = "[" & Trim(Str(BinMin)) & "]"
         xdmax.Text = "[" & Trim(Str(BinMax)) & "]"
@@ -810,8 +810,8 @@ Public Class FrmScalingEdit
         frmS.ApplicaStileForm(Me)
         Call CalneZa.EvneZa.Carico_lingua_form(ModuloImpostazioni.LinguaCorrente, ModuloLingue.DizionarioLingue, Me, Me.Name, True)
 
-        ToolTip1.SetToolTip(ScalingPreviewMin, ModuloGenerale.GetML("frmScalingEdit", "TOOLTIP_LIMITSTOSCALING", Nothing))
-        ToolTip1.SetToolTip(ScalingPreviewMax, ModuloGenerale.GetML("frmScalingEdit", "TOOLTIP_LIMITSTOSCALING", Nothing))
+        ToolTip1.SetToolTip(ScalingPreviewMin, GetLangItem("frmScalingEdit", "TOOLTIP_LIMITSTOSCALING", Nothing))
+        ToolTip1.SetToolTip(ScalingPreviewMax, GetLangItem("frmScalingEdit", "TOOLTIP_LIMITSTOSCALING", Nothing))
 
         ' With the form disabled and FormInizializzato still False, filling the four fields
         ' triggers neither validation nor preview.

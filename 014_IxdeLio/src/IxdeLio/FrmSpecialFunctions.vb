@@ -149,7 +149,7 @@ Public Class FrmSpecialFunctions
         If DeviceDataSet.Tables.Contains("TabDatalogger") Then
             ' Removing asks for confirmation first. Answering No leaves the table and the flags
             ' untouched.
-            Dim result As MsgBoxResult = BRISATIX_MsgBox(sFunzione, sSottoFunzione, Id_form_corrente, MsgBoxStyle.YesNo, 68, LabelDatalogger.Text)
+            Dim result As MsgBoxResult = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 68, LabelDatalogger.Text)
 
             If result = MsgBoxResult.Yes Then
                 DeviceDataSet.Tables.Remove("TabDatalogger")
@@ -246,7 +246,7 @@ Public Class FrmSpecialFunctions
             Dim ds_new As New DataSet
             ds_new.ReadXml(nomeXML)
             If Not ds_new.Tables.Contains(nometabella) Then
-                BRISATIX_MsgBox(sFunzione, sSottoFunzione, Id_form_corrente, MsgBoxStyle.OkOnly, 69, nometabella)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 69, nometabella)
                 Exit Sub
             End If
 
@@ -368,7 +368,7 @@ Public Class FrmSpecialFunctions
     End Sub
     Private Sub OscilloscopePictureBox_Click(sender As Object, e As EventArgs) Handles OscilloscopePictureBox.Click
         If DeviceDataSet.Tables.Contains("TabOscilloscope") Then
-            Dim result As MsgBoxResult = BRISATIX_MsgBox(sFunzione, sSottoFunzione, Id_form_corrente, MsgBoxStyle.YesNo, 68, LabelOscilloscope.Text)
+            Dim result As MsgBoxResult = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 68, LabelOscilloscope.Text)
 
             If result = MsgBoxResult.Yes Then
                 DeviceDataSet.Tables.Remove("TabOscilloscope")

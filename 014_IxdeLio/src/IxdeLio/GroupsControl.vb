@@ -88,7 +88,7 @@ Public Class GroupsControl
                 ' vbCrLf & "A B".
                 DescriptorList = Join(Collegamenti, " ")
                 Dim msgboxstring() As String = {vbCrLf & DescriptorList}
-                CallMsgBox(GDS_DeviceEditor.ID, GDS_DeviceEditor.Sequenza, SottoSequenceDeviceEditor.frmDeviceEditor, MsgBoxStyle.OkOnly, DictionaryMessageEditor.MSG8, msgboxstring)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, DictionaryMessageEditor.MSG8, msgboxstring)
             Else
                 Ricordo.Delete()
                 Call SegnalaModificaDati(True)
@@ -420,7 +420,7 @@ Public Class GroupsControl
 
             If TrovaRecordInBaseAFiltro("Groups", nuoviFiltri, nuovoGruppone, vecchioID) Then
                 Dim msgboxstring() As String = {""}
-                CallMsgBox(GDS_DeviceEditor.ID, GDS_DeviceEditor.Sequenza, SottoSequenceDeviceEditor.frmDeviceEditor, MsgBoxStyle.OkOnly, DictionaryMessageEditor.MSG13, msgboxstring)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, DictionaryMessageEditor.MSG13, msgboxstring)
                 ' On a clash, GROUP_ID is set back to the old ID and no table is changed.
                 GROUP_ID.Text = vecchioID
                 CambioInCorso = False
@@ -484,7 +484,7 @@ Public Class GroupsControl
         ' An ID already in Groups is refused with the same message as in the rename.
         If TrovaRecordInBaseAFiltro("Groups", nuoviFiltri, risposta, "") Then
             Dim msgboxstring() As String = {""}
-            CallMsgBox(GDS_DeviceEditor.ID, GDS_DeviceEditor.Sequenza, SottoSequenceDeviceEditor.frmDeviceEditor, MsgBoxStyle.OkOnly, DictionaryMessageEditor.MSG13, msgboxstring)
+            Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, DictionaryMessageEditor.MSG13, msgboxstring)
             Exit Sub
         End If
         Dim insRic As DataRow
@@ -1143,7 +1143,7 @@ Tabella_ricerca_ricordo4:
         Dim nomecolonna As String
         nomecolonna = GROUP_DATAGRID.Columns(col).DataPropertyName
         Dim Msgboxstring() As String = {GROUP_DATAGRID.Columns(col).HeaderText}
-        Dim risposta As MsgBoxResult = CallMsgBox(GDS_DeviceEditor.ID, GDS_DeviceEditor.Sequenza, SottoSequenceDeviceEditor.frmDeviceEditor, MsgBoxStyle.YesNo, DictionaryMessageEditor.MSG1, Msgboxstring)
+        Dim risposta As MsgBoxResult = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, DictionaryMessageEditor.MSG1, Msgboxstring)
         If risposta = MsgBoxResult.No Then Exit Sub
         ' The first instance is disabled during the rewrite and re-enabled at the end.
         GetFirstInstance.Enabled = False

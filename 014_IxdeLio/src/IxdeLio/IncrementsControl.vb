@@ -57,7 +57,7 @@ Public Class IncrementsControl
 
             If ControlloEsistenza_ID_Tabella("Increments", "ID='" + IDIncrement + "'", IDIncrement, "") Then
                 Dim append_Table() As String = {""}
-                msgBox_UC(DbLingue, TabellaMessaggi, LinguaCorrente, MsgBoxStyle.OkOnly, 11, append_Table)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 11, append_Table)
             Else
                 Exit While
             End If
@@ -174,7 +174,7 @@ Public Class IncrementsControl
             Dim selez_filtro As String = "ID='" + ID_Nome_NUOVO + "'"
             If ControlloEsistenza_ID_Tabella("Increments", selez_filtro, ID_Nome_NUOVO, ID_Nome_OLD) Then
                 Dim append_Table() As String = {""}
-                msgBox_UC(DbLingue, TabellaMessaggi, LinguaCorrente, MsgBoxStyle.OkOnly, 11, append_Table)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 11, append_Table)
                 System.Windows.Forms.Cursor.Current = byRefCursor
                 bValidanuovonomeIncrement = False
                 Increments_Navigator_text.Enabled = Not bValidanuovonomeIncrement
@@ -251,7 +251,7 @@ Public Class IncrementsControl
                 Next
                 stringa = Join(arrayList, " ")
                 Dim append_Table() As String = {vbCrLf + stringa}
-                msgBox_UC(DbLingue, TabellaMessaggi, LinguaCorrente, MsgBoxStyle.OkOnly, 13, append_Table)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 13, append_Table)
                 Exit Sub
             End If
 

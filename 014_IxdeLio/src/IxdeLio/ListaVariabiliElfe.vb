@@ -17,8 +17,8 @@ Public Class ListaVariabiliElfe
 
     Private Sub ListaVariabiliElfe_Load(sender As Object, e As EventArgs) Handles Me.Load
         'MultiLanguage
-        MAXRESULTCOUNT_LABEL.Text = GetTraduzione("frmELFSymbolsCheck", "MAXRESULTCOUNT", Nothing)
-        RESULTCOUNT_LABEL.Text = GetTraduzione("frmELFSymbolsCheck", "RESULTCOUNT", Nothing)
+        MAXRESULTCOUNT_LABEL.Text = GetLangItem("frmELFSymbolsCheck", "MAXRESULTCOUNT", Nothing)
+        RESULTCOUNT_LABEL.Text = GetLangItem("frmELFSymbolsCheck", "RESULTCOUNT", Nothing)
     End Sub
 
     Private Sub ListaElfa_CellClick(sender As Object, e As DataGridViewCellEventArgs) Handles ListaElfa.CellClick

@@ -59,21 +59,21 @@ Partial Public Class Memory_Control
                 MemoryItemDescription.Tag = "DescL" & Trim(Str(SelectedLanguage))
 
                 SRecordStartAddress.Text = MemoryMapDataRow("SRecordStartAddress")
-                VToolTip.SetToolTip(SRecordStartAddress, Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "XA_TOOLTIP"))
+                VToolTip.SetToolTip(SRecordStartAddress, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
 
                 SRecordMaxSize.Text = MemoryMapDataRow("SRecordMaxSize")
-                VToolTip.SetToolTip(SRecordMaxSize, Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "SIZE"))
+                VToolTip.SetToolTip(SRecordMaxSize, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "SIZE"))
 
                 SRecordFill.Text = MemoryMapDataRow("SRecordFill")
-                VToolTip.SetToolTip(SRecordFill, Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "FILLER"))
+                VToolTip.SetToolTip(SRecordFill, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "FILLER"))
                 ' This column is optional. When it is absent, the checkbox keeps whatever state
                 ' the previous record left.
                 If MemoryMapDataRow.Table.Columns.Contains("SRecordAutoGen") Then AutomaticallyCreateS19CopyOfHdrCptFile.Checked = MemoryMapDataRow("SRecordAutoGen")
-                VToolTip.SetToolTip(AutomaticallyCreateS19CopyOfHdrCptFile, Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "CHECK_AUTO_SRecord"))
+                VToolTip.SetToolTip(AutomaticallyCreateS19CopyOfHdrCptFile, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "CHECK_AUTO_SRecord"))
 
                 IDBox.Text = MemoryMapDataRow("ID")
                 BinaryBox.Checked = MemoryMapDataRow("Binary_Format")
-                VToolTip.SetToolTip(BinaryBox, Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "BINARYFORMAT"))
+                VToolTip.SetToolTip(BinaryBox, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "BINARYFORMAT"))
                 ' Hidden by default; the Select below shows it again for calibration types 1 to 3.
                 BinaryBox.Visible = False
                 ' The combo index is the stored calibration type, so item order must match the
@@ -130,10 +130,10 @@ Partial Public Class Memory_Control
                 MainCalibrationParametersGroup.Visible = CInt(MemoryMapDataRow("CalibrationType")) = 1
 
                 XA_FlashStartAddress.Text = MemoryMapDataRow("XA_FlashStartAddress")
-                VToolTip.SetToolTip(XA_FlashStartAddress, Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "ADDRESS_K1") & vbCrLf & vbCrLf & Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "XA_TOOLTIP"))
+                VToolTip.SetToolTip(XA_FlashStartAddress, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS_K1") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
 
                 ReadableByApplicationCheck.Checked = MemoryMapDataRow("ReadableByApplication")
-                VToolTip.SetToolTip(ReadableByApplicationCheck, Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "READABLEBYAPP"))
+                VToolTip.SetToolTip(ReadableByApplicationCheck, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "READABLEBYAPP"))
                 ' The address group only applies when the application can read this memory.
                 MMAddressGB.Visible = ReadableByApplicationCheck.Checked
 
@@ -141,13 +141,13 @@ Partial Public Class Memory_Control
                 ' In mode 2 this field can hold a value, so the tooltip explains values before
                 ' addresses.
                 If ModeComboBox.SelectedIndex = 2 Then
-                    VToolTip.SetToolTip(XA_AMMStartAddress, Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "VALUE") & vbCrLf & vbCrLf & Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "XA_TOOLTIP"))
+                    VToolTip.SetToolTip(XA_AMMStartAddress, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "VALUE") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
                 Else
-                    VToolTip.SetToolTip(XA_AMMStartAddress, Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "XA_TOOLTIP"))
+                    VToolTip.SetToolTip(XA_AMMStartAddress, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
                 End If
 
                 XAV_SizeBox.Text = MemoryMapDataRow("XAV_SizeValue")
-                VToolTip.SetToolTip(XAV_SizeBox, Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "VALUE") & vbCrLf & vbCrLf & Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "XA_TOOLTIP"))
+                VToolTip.SetToolTip(XAV_SizeBox, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "VALUE") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
 
                 ' The range is given either by a size or by a stop address. When a size is present
                 ' the stop address is blanked, so only one of the two is ever shown.
@@ -156,46 +156,46 @@ Partial Public Class Memory_Control
                 Else
                     XA_AMMStopAddress.Text = ""
                 End If
-                VToolTip.SetToolTip(XA_AMMStopAddress, Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "XA_TOOLTIP"))
+                VToolTip.SetToolTip(XA_AMMStopAddress, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
 
 
                 XAV_PageSizeValue.Text = MemoryMapDataRow("XAV_PageSizeValue")
-                VToolTip.SetToolTip(XAV_PageSizeValue, Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "PAGESIZE") & vbCrLf & vbCrLf & Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "VALUE_E"))
+                VToolTip.SetToolTip(XAV_PageSizeValue, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "PAGESIZE") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "VALUE_E"))
 
                 ' The same helper reads both delays; the "_PermanentWrite" suffix selects the
                 ' permanent-write column set.
                 ByteUpdateDelay.Text = DorroLio.ZenbeDor.ByteUpdateDelayFromOpenedDatabase(MemoryMapDataRow)
-                VToolTip.SetToolTip(ByteUpdateDelay, Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "CALIBRATIONPAUSE"))
+                VToolTip.SetToolTip(ByteUpdateDelay, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "CALIBRATIONPAUSE"))
 
 
                 XA_AMMStartAddress_PermanentWrite.Text = MemoryMapDataRow("XA_AMMStartAddress_PermanentWrite")
                 If ModeComboBox.SelectedIndex = 2 Then
-                    VToolTip.SetToolTip(XA_AMMStartAddress_PermanentWrite, Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "VALUE") & vbCrLf & vbCrLf & Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "XA_TOOLTIP"))
+                    VToolTip.SetToolTip(XA_AMMStartAddress_PermanentWrite, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "VALUE") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
                 Else
-                    VToolTip.SetToolTip(XA_AMMStartAddress_PermanentWrite, Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "XA_TOOLTIP"))
+                    VToolTip.SetToolTip(XA_AMMStartAddress_PermanentWrite, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
                 End If
 
                 XAV_SizeBox_PermanentWrite.Text = MemoryMapDataRow("XAV_SizeValue_PermanentWrite")
-                VToolTip.SetToolTip(XAV_SizeBox_PermanentWrite, Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "VALUE") & vbCrLf & vbCrLf & Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "XA_TOOLTIP"))
+                VToolTip.SetToolTip(XAV_SizeBox_PermanentWrite, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "VALUE") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
 
                 If XAV_SizeBox_PermanentWrite.Text = "" Then
                     XA_AMMStopAddress_PermanentWrite.Text = MemoryMapDataRow("XA_AMMStopAddress_PermanentWrite")
                 Else
                     XA_AMMStopAddress_PermanentWrite.Text = ""
                 End If
-                VToolTip.SetToolTip(XA_AMMStopAddress_PermanentWrite, Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "XA_TOOLTIP"))
+                VToolTip.SetToolTip(XA_AMMStopAddress_PermanentWrite, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
 
                 XAV_PageSizeValue_PermanentWrite.Text = MemoryMapDataRow("XAV_PageSizeValue_PermanentWrite")
-                VToolTip.SetToolTip(XAV_PageSizeValue_PermanentWrite, Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "PAGESIZE") & vbCrLf & vbCrLf & Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "VALUE_E"))
+                VToolTip.SetToolTip(XAV_PageSizeValue_PermanentWrite, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "PAGESIZE") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "VALUE_E"))
 
                 ByteUpdateDelay_PermanentWrite.Text = DorroLio.ZenbeDor.ByteUpdateDelayFromOpenedDatabase(MemoryMapDataRow, "_PermanentWrite")
-                VToolTip.SetToolTip(ByteUpdateDelay_PermanentWrite, Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "CALIBRATIONPAUSE"))
+                VToolTip.SetToolTip(ByteUpdateDelay_PermanentWrite, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "CALIBRATIONPAUSE"))
 
                 EditableBox.Checked = MemoryMapDataRow("Editable")
-                VToolTip.SetToolTip(EditableBox, Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "EDITABLE"))
+                VToolTip.SetToolTip(EditableBox, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "EDITABLE"))
 
                 ReadOnlyBox.Checked = MemoryMapDataRow("ReadOnly")
-                VToolTip.SetToolTip(ReadOnlyBox, Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "READONLY"))
+                VToolTip.SetToolTip(ReadOnlyBox, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "READONLY"))
 
                 LearnEnable.Checked = MemoryMapDataRow("LearnEnable")
 
@@ -236,7 +236,7 @@ Partial Public Class Memory_Control
                 MaxShutDownTime.Text = CStr(MemoryMapDataRow("MaxShutDownTime"))
 
                 XA_ShutDownTimeAddressBox.Text = MemoryMapDataRow("XA_ShutDownTimeAddress")
-                VToolTip.SetToolTip(XA_ShutDownTimeAddressBox, Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "XA_TOOLTIP"))
+                VToolTip.SetToolTip(XA_ShutDownTimeAddressBox, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
                 G1ScalingShutDownTime.Text = MemoryMapDataRow("G1ScalingShutDownTime")
                 O1ScalingShutDownTime.Text = MemoryMapDataRow("O1ScalingShutDownTime")
                 G2ScalingShutDownTime.Text = MemoryMapDataRow("G2ScalingShutDownTime")
@@ -256,7 +256,7 @@ Partial Public Class Memory_Control
                     LabelReset.Visible = False
                 End If
 
-                VToolTip.SetToolTip(XA_ResetECUAddress, Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(FlagLng, DatabaseName, CurrentLanguage, "XA_TOOLTIP"))
+                VToolTip.SetToolTip(XA_ResetECUAddress, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
 
                 MaxDownloadBuffer.Text = MemoryMapDataRow("MaxDownloadBuffer")
 
@@ -279,40 +279,40 @@ Partial Public Class Memory_Control
 
                 ' Each column Name must equal the memory-map column it shows, because the fill
                 ' loop below matches them by name. Only the header text is localized.
-                LearnDataGrid.Columns.Add("XA_LearnStartAddress", Gestione_Stringhe(FormName, "LEARN_BEGADD", Nothing))
-                LearnDataGrid.Columns.Add("XA_LearnStopAddress", Gestione_Stringhe(FormName, "LEARN_ENDADD", Nothing))
-                LearnDataGrid.Columns.Add("XAV_LearnSizeValue", Gestione_Stringhe(FormName, "LEARN_SIZEV", Nothing))
-                LearnDataGrid.Columns.Add("OffsetTInjLim", Gestione_Stringhe(FormName, "LEARN_OTINJLIM", Nothing))
-                LearnDataGrid.Columns.Add("OffsetTInjLearn", Gestione_Stringhe(FormName, "LEARN_OTINJLEARN", Nothing))
-                LearnDataGrid.Columns.Add("NumBrkX", Gestione_Stringhe(FormName, "LEARN_NBRKX", Nothing))
-                LearnDataGrid.Columns.Add("NumBrkY", Gestione_Stringhe(FormName, "LEARN_NBRKY", Nothing))
-                LearnDataGrid.Columns.Add("NumBrkT", Gestione_Stringhe(FormName, "LEARN_NBRKT", Nothing))
-                LearnDataGrid.Columns.Add("NumBrkXBoost", Gestione_Stringhe(FormName, "LEARN_NBRKXBOOST", Nothing))
-                LearnDataGrid.Columns.Add("NumBrkYBoost", Gestione_Stringhe(FormName, "LEARN_NBRKYBOOST", Nothing))
+                LearnDataGrid.Columns.Add("XA_LearnStartAddress", GetLangItem(FormName, "LEARN_BEGADD", Nothing))
+                LearnDataGrid.Columns.Add("XA_LearnStopAddress", GetLangItem(FormName, "LEARN_ENDADD", Nothing))
+                LearnDataGrid.Columns.Add("XAV_LearnSizeValue", GetLangItem(FormName, "LEARN_SIZEV", Nothing))
+                LearnDataGrid.Columns.Add("OffsetTInjLim", GetLangItem(FormName, "LEARN_OTINJLIM", Nothing))
+                LearnDataGrid.Columns.Add("OffsetTInjLearn", GetLangItem(FormName, "LEARN_OTINJLEARN", Nothing))
+                LearnDataGrid.Columns.Add("NumBrkX", GetLangItem(FormName, "LEARN_NBRKX", Nothing))
+                LearnDataGrid.Columns.Add("NumBrkY", GetLangItem(FormName, "LEARN_NBRKY", Nothing))
+                LearnDataGrid.Columns.Add("NumBrkT", GetLangItem(FormName, "LEARN_NBRKT", Nothing))
+                LearnDataGrid.Columns.Add("NumBrkXBoost", GetLangItem(FormName, "LEARN_NBRKXBOOST", Nothing))
+                LearnDataGrid.Columns.Add("NumBrkYBoost", GetLangItem(FormName, "LEARN_NBRKYBOOST", Nothing))
 
-                LearnDataGrid.Columns.Add("XA_ResetAddress", Gestione_Stringhe(FormName, "LEARN_RESADD", Nothing))
-                LearnDataGrid.Columns.Add("XA_EnableAddress", Gestione_Stringhe(FormName, "LEARN_ENAADD", Nothing))
-                LearnDataGrid.Columns.Add("XAV_OffsetTInjMapValue", Gestione_Stringhe(FormName, "LEARN_OTIMAPV", Nothing))
-                LearnDataGrid.Columns.Add("XAV_OffsetTInjMapBValue", Gestione_Stringhe(FormName, "LEARN_OTIMAPBV", Nothing))
-                LearnDataGrid.Columns.Add("XAV_OffsetTInjMapCValue", Gestione_Stringhe(FormName, "LEARN_OTIMAPCV", Nothing))
-                LearnDataGrid.Columns.Add("XAV_OffsetTInjMap3DValue", Gestione_Stringhe(FormName, "LEARN_OTIMAP3DV", Nothing))
-                LearnDataGrid.Columns.Add("XAV_OffsetActiveTinjMapByteValue", Gestione_Stringhe(FormName, "LEARN_OATIMBV", Nothing))
+                LearnDataGrid.Columns.Add("XA_ResetAddress", GetLangItem(FormName, "LEARN_RESADD", Nothing))
+                LearnDataGrid.Columns.Add("XA_EnableAddress", GetLangItem(FormName, "LEARN_ENAADD", Nothing))
+                LearnDataGrid.Columns.Add("XAV_OffsetTInjMapValue", GetLangItem(FormName, "LEARN_OTIMAPV", Nothing))
+                LearnDataGrid.Columns.Add("XAV_OffsetTInjMapBValue", GetLangItem(FormName, "LEARN_OTIMAPBV", Nothing))
+                LearnDataGrid.Columns.Add("XAV_OffsetTInjMapCValue", GetLangItem(FormName, "LEARN_OTIMAPCV", Nothing))
+                LearnDataGrid.Columns.Add("XAV_OffsetTInjMap3DValue", GetLangItem(FormName, "LEARN_OTIMAP3DV", Nothing))
+                LearnDataGrid.Columns.Add("XAV_OffsetActiveTinjMapByteValue", GetLangItem(FormName, "LEARN_OATIMBV", Nothing))
 
-                LearnDataGrid.Columns.Add("XAV_OffsetTypeMapValue", Gestione_Stringhe(FormName, "LEARN_OTYPEMAPV", Nothing))
+                LearnDataGrid.Columns.Add("XAV_OffsetTypeMapValue", GetLangItem(FormName, "LEARN_OTYPEMAPV", Nothing))
 
-                LearnDataGrid.Columns.Add("XA_StartBoostAddress", Gestione_Stringhe(FormName, "LEARN_BOOSTBEGADD", Nothing))
-                LearnDataGrid.Columns.Add("XAV_OffsetBoostMapValue", Gestione_Stringhe(FormName, "LEARN_BOOSTMAPOFFSET", Nothing))
+                LearnDataGrid.Columns.Add("XA_StartBoostAddress", GetLangItem(FormName, "LEARN_BOOSTBEGADD", Nothing))
+                LearnDataGrid.Columns.Add("XAV_OffsetBoostMapValue", GetLangItem(FormName, "LEARN_BOOSTMAPOFFSET", Nothing))
 
-                LearnDataGrid.Columns.Add("XA_DefaultStatusAddress", Gestione_Stringhe(FormName, "LEARN_DEFAULTSTATUS", Nothing))
+                LearnDataGrid.Columns.Add("XA_DefaultStatusAddress", GetLangItem(FormName, "LEARN_DEFAULTSTATUS", Nothing))
 
-                LearnDataGrid.Columns.Add("XA_ResetFuelLearnAddress", Gestione_Stringhe(FormName, "LEARN_RESETFUELLEARN", Nothing))
-                LearnDataGrid.Columns.Add("XA_ResetBoostLearnAddress", Gestione_Stringhe(FormName, "LEARN_RESETBOOSTLEARN", Nothing))
-                LearnDataGrid.Columns.Add("XA_ResetKnockLearnAddress", Gestione_Stringhe(FormName, "LEARN_RESETKNOCKLEARN", Nothing))
-                LearnDataGrid.Columns.Add("XA_ThrottlePositionLearnAddress", Gestione_Stringhe(FormName, "LEARN_RESETTHROTTLEPOSITIONLEARN", Nothing))
-                LearnDataGrid.Columns.Add("XA_ResetAllAddress", Gestione_Stringhe(FormName, "LEARN_RESETALL", Nothing))
-                LearnDataGrid.Columns.Add("XA_UpdateFuelLearnAddress", Gestione_Stringhe(FormName, "LEARN_UPDATEFUELLEARN", Nothing))
-                LearnDataGrid.Columns.Add("FuelLearnValueSize", Gestione_Stringhe(FormName, "LEARN_FUELLEARNVALUESIZE", Nothing))
-                LearnDataGrid.Columns.Add("TInjValueSize", Gestione_Stringhe(FormName, "LEARN_TINJVALUESIZE", Nothing))
+                LearnDataGrid.Columns.Add("XA_ResetFuelLearnAddress", GetLangItem(FormName, "LEARN_RESETFUELLEARN", Nothing))
+                LearnDataGrid.Columns.Add("XA_ResetBoostLearnAddress", GetLangItem(FormName, "LEARN_RESETBOOSTLEARN", Nothing))
+                LearnDataGrid.Columns.Add("XA_ResetKnockLearnAddress", GetLangItem(FormName, "LEARN_RESETKNOCKLEARN", Nothing))
+                LearnDataGrid.Columns.Add("XA_ThrottlePositionLearnAddress", GetLangItem(FormName, "LEARN_RESETTHROTTLEPOSITIONLEARN", Nothing))
+                LearnDataGrid.Columns.Add("XA_ResetAllAddress", GetLangItem(FormName, "LEARN_RESETALL", Nothing))
+                LearnDataGrid.Columns.Add("XA_UpdateFuelLearnAddress", GetLangItem(FormName, "LEARN_UPDATEFUELLEARN", Nothing))
+                LearnDataGrid.Columns.Add("FuelLearnValueSize", GetLangItem(FormName, "LEARN_FUELLEARNVALUESIZE", Nothing))
+                LearnDataGrid.Columns.Add("TInjValueSize", GetLangItem(FormName, "LEARN_TINJVALUESIZE", Nothing))
 
                 ' A single row holds the learn parameters of this one record.
                 LearnDataGrid.Rows.Add()

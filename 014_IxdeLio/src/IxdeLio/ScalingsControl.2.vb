@@ -280,7 +280,7 @@ Partial Public Class ScalingsControl
                 ' set excludes quotes, so the filter stays well formed.
                 If uTrovaRecord("CalibrationScalings", percorsoFileIntero, inputKey, "") Then
                     Dim msgArgs() As String = {""}
-                    mCroNotI(CondIdTexts.CondIdTitle, CondIdTexts.CondIdPrompt, GeneralTexts.KeyLabel, MsgBoxStyle.OkOnly, 11, msgArgs)
+                    Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 11, msgArgs)
                 Else
                     Exit Do
                 End If

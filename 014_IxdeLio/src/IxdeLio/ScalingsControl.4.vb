@@ -17,7 +17,7 @@ Partial Public Class ScalingsControl
                             ' The menu is rebuilt on every right-click, so old items are cleared
                             ' first to keep them from piling up.
                             ContextMenuStrip1.Items.Clear()
-                            Dim itemToScaling As New ToolStripMenuItem(PermissionManager.GetResText("frmDeviceEditor", "MENU_MOVEITEMTOSCALING", Nothing))
+                            Dim itemToScaling As New ToolStripMenuItem(GetLangItem("frmDeviceEditor", "MENU_MOVEITEMTOSCALING", Nothing))
                             ContextMenuStrip1.Items.Add(itemToScaling)
                             Dim CurrentRowView As DataRowView = ScalingsNavigator.BindingSource.Current
                             Dim CurrentRow As DataRow = CurrentRowView.Row

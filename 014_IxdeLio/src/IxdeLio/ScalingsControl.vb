@@ -23,9 +23,9 @@ Partial Public Class ScalingsControl
         ImpostaControllo(Me)
         EvneZa.Carico_lingua_form(SILiveproject, DordaTra, Me, "frmDeviceEditor", True)
         ScalingsNavigator.Visible = True
-        Scalings_Navigator_Aggiungi.Text = MivoNex.TestoLingua(MivoNex.FormPrincipale.Name, "BUTTON_COMMON_ADD", Nothing)
-        Scalings_Navigator_Elimina.Text = MivoNex.TestoLingua(MivoNex.FormPrincipale.Name, "BUTTON_COMMON_DELETE", Nothing)
-        Scalings_Navigator_EliminaInutilizzati.Text = MivoNex.TestoLingua(MivoNex.FormPrincipale.Name, "BUTTON_COMMON_DELETE_UNUSED", Nothing)
+        Scalings_Navigator_Aggiungi.Text = GetLangItem(MivoNex.FormPrincipale.Name, "BUTTON_COMMON_ADD", Nothing)
+        Scalings_Navigator_Elimina.Text = GetLangItem(MivoNex.FormPrincipale.Name, "BUTTON_COMMON_DELETE", Nothing)
+        Scalings_Navigator_EliminaInutilizzati.Text = GetLangItem(MivoNex.FormPrincipale.Name, "BUTTON_COMMON_DELETE_UNUSED", Nothing)
         MivoNex.ImpostaNavigator(ScalingsNavigator)
 
     End Sub
@@ -165,7 +165,7 @@ Partial Public Class ScalingsControl
             ' A True result aborts the rename after message 11, before any table is touched.
             If creaNuovoCodice("CalibrationScalings", filter, nuovonome, CurrentScaling_ID) Then
                 Dim messaggio() As String = {""}
-                CustomMsgBox(SILiveproject, SILiveLingua, DordaTra, MsgBoxStyle.OkOnly, 11, messaggio)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 11, messaggio)
                 Cursor.Current = cursore
                 aggiornamentoNomeScalingInCorso = False
                 Scalings_Navigator_text.Enabled = Not aggiornamentoNomeScalingInCorso
@@ -318,7 +318,7 @@ Partial Public Class ScalingsControl
                 ' Names are joined with single spaces, and the message puts them on a new line.
                 messaggio = Join(nomi_collegati, Chr(32))
                 Dim varmsg() As String = {vbCrLf & messaggio}
-                CustomMsgBox(SILiveproject, SILiveLingua, DordaTra, MsgBoxStyle.OkOnly, 13, varmsg)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 13, varmsg)
             Else
                 ' The row is removed only after the reference search came back empty.
                 CurrentCalibrationScalingRow.Delete()

@@ -234,7 +234,7 @@ Partial Public Class Values_Control
 
                         If requestedTypeCodeNumber = 50 Then
                             If NameAndDateRecordAlreadyExistsInCalibrationValues() Then
-                                MsgBoxLingua(LINGUE, LI, TitoloMessaggi, MsgBoxStyle.OkOnly, 90)
+                                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 90)
                                 acceptedTypeCodeNumber = CInt(cvRow("Type"))
                             Else
                                 newToolTip = MainFormWrapper.Msg("ToolTip", "NAMEANDDATEFIELD_CONVENTION")
@@ -243,7 +243,7 @@ Partial Public Class Values_Control
 
                         If requestedTypeCodeNumber = 10 Then
                             If CheckSumRecordAlreadyExistsInCalibrationValues() Then
-                                MsgBoxLingua(LINGUE, LI, TitoloMessaggi, MsgBoxStyle.OkOnly, 91)
+                                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 91)
                                 acceptedTypeCodeNumber = CInt(cvRow("Type"))
                             Else
                                 Dim SubTypeID As ECTCheckSumProvider.CheckSum.CheckSumTypeId = CType(CUShort(cvRow("SubType")), ECTCheckSumProvider.CheckSum.CheckSumTypeId)
@@ -417,20 +417,20 @@ Partial Public Class Values_Control
                 ErroreProtetto = New String(-1) {}
                 ErroreProtetto = New String(0) {}
                 ErroreProtetto(0) = Join(ValuesNotFound.ToArray(), ", ")
-                MsgBoxLingua(LINGUE, LI, TitoloMessaggi, MsgBoxStyle.OkOnly, 94, ErroreProtetto)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 94, ErroreProtetto)
             End If
 
             ' When no selected row can be deleted, the message is shown and nothing is changed.
             If elenco.Count = 0 Then
                 ErroreProtetto = New String() {}
-                MsgBoxLingua(LINGUE, LI, TitoloMessaggi, MsgBoxStyle.OkOnly, 95, ErroreProtetto)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 95, ErroreProtetto)
                 Exit Sub
             Else
                 ErroreProtetto = New String(0) {}
                 ErroreProtetto(0) = CStr(elenco.Count)
                 ' The confirmation defaults to No. The number of rows to delete is passed as the
                 ' message argument; for example, 3 rows gives "3".
-                If MsgBoxLingua(LINGUE, LI, TitoloMessaggi, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 3, ErroreProtetto) = MsgBoxResult.Yes Then
+                If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 3, ErroreProtetto) = MsgBoxResult.Yes Then
 
                     ' The forms are made read-only and the grid is hidden while rows are deleted.
                     ' The earlier read-only state is restored afterwards.

@@ -183,7 +183,7 @@ Partial Public Class Values_Control
             ' the user confirms.
             If Not OnlyELFSections Then
                 If datapropertyname = "OffsetByte" Then
-                    Dim risp As MsgBoxResult = MostraMessaggio(TabellaMessaggi, LinguaSelezionata, TitoloMessaggi, MsgBoxStyle.YesNo, 5, _
+                    Dim risp As MsgBoxResult = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 5, _
                                                     {VALUES_ALL.Columns.Item(MOUSECLICKEDCOL_Index).HeaderText})
                     If risp = MsgBoxResult.No Then Exit Sub
                     ' The main form stays disabled while the table is empty and being refilled.
@@ -286,13 +286,13 @@ Partial Public Class Values_Control
             Next
             ParticalMessage = ParticalMessage & ((ControlChars.NewLine))
             If ListaRigheDaRiscalare.Count = 0 Then
-                MostraMessaggio(TabellaMessaggi, LinguaSelezionata, TitoloMessaggi, MsgBoxStyle.OkOnly, 151, [paramArray])
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 151, [paramArray])
             Else
                 [paramArray] = New String(0) {}
                 [paramArray](0) = CStr(ListaRigheDaRiscalare.Count)
                 ' DefaultButton2 makes No the default answer. The message gets the number of rows
                 ' to rescale.
-                If MostraMessaggio(TabellaMessaggi, LinguaSelezionata, TitoloMessaggi, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 150, [paramArray]) = MsgBoxResult.Yes Then
+                If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 150, [paramArray]) = MsgBoxResult.Yes Then
                     Dim VariablesChanged As Boolean
                     Dim StatoOrdinamentoPrecedente As Boolean = GrigliaNonOrdinata(True)
 

@@ -887,7 +887,7 @@ Public Class VirtualChannelsControl
         ' The single message parameter is the number of channels added, for example "3".
         Stringataaaa_(0) = Trim(Str(contatore_record_Virtualchannels_inseriti))
         Stringataaaa_(1) = ""
-        MESSAGGIO_LINGUA(LINGUA_PUBLIC_DLL, GRUPPO_DI_APP_DEVEDITOR, ID_LINGUA_IN_USO, MsgBoxStyle.OkOnly, 59, Stringataaaa_)
+        Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 59, Stringataaaa_)
         MAIN_FORM.Enabled = True
 
     End Sub
@@ -984,7 +984,7 @@ Public Class VirtualChannelsControl
         Dim qwe(0) As String
         qwe(0) = VIRTUALCHANNELS_ALL.Columns(columnIndex).HeaderText
 
-        If MESSAGGIO_LINGUA(LINGUA_PUBLIC_DLL, GRUPPO_DI_APP_DEVEDITOR, ID_LINGUA_IN_USO, MsgBoxStyle.YesNo, 5, qwe) = MsgBoxResult.No Then
+        If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 5, qwe) = MsgBoxResult.No Then
             Exit Sub
         End If
 
@@ -1186,7 +1186,7 @@ Public Class VirtualChannelsControl
             If Not MODALITA_ESPERTO Then
                 If Not (IndiceRecordCanaleVirtualeCorrenteBase0 = DeviceDataSet.Tables("VirtualChannels").Rows.Count - 1) Then
                     Dim parametriMessaggio() As String = {""}
-                    MESSAGGIO_LINGUA(LINGUA_PUBLIC_DLL, GRUPPO_DI_APP_DEVEDITOR, ID_LINGUA_IN_USO, MsgBoxStyle.OkOnly, 29, parametriMessaggio)
+                    Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 29, parametriMessaggio)
                     Return
                 End If
             End If
@@ -1217,7 +1217,7 @@ Public Class VirtualChannelsControl
                 parametri(0) = CStr(righeSelezionate.Count)
 
                 ' The confirmation defaults to No and shows the number of rows, not their IDs.
-                If MESSAGGIO_LINGUA(LINGUA_PUBLIC_DLL, GRUPPO_DI_APP_DEVEDITOR, ID_LINGUA_IN_USO, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 3, parametri) = MsgBoxResult.Yes Then
+                If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 3, parametri) = MsgBoxResult.Yes Then
                     righeSelezionate.Sort()
                     ' Deletion runs from the highest index down. A bound view drops a row as soon
                     ' as it is deleted, and this order keeps the lower grid indices pointing at

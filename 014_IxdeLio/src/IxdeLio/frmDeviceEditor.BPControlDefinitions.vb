@@ -587,7 +587,7 @@ Partial Public Class BpControl
 
             ElseIf numrowstrovate > 1 Then
                 Dim mystringtable() As String = {}
-                MsgBoxLingua(rm, rmMsg, cultureInfo, MsgBoxStyle.OkOnly, 92, mystringtable)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 92, mystringtable)
                 test = ""
                 Exit Sub
             End If
@@ -661,7 +661,7 @@ Partial Public Class BpControl
         test = ReferenceChannelBoxText
         Dim mystringtable() As String = {test}
 
-        Select Case MsgBoxLingua(rm, rmMsg, cultureInfo, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 67, mystringtable)
+        Select Case Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 67, mystringtable)
             Case MsgBoxResult.No
                 Exit Sub
             Case MsgBoxResult.Yes
@@ -1282,7 +1282,7 @@ Partial Public Class BpControl
 
             ElseIf numrowstrovate > 1 Then
                 Dim mystringtable() As String = {}
-                MsgBoxLingua(rm, rmMsg, cultureInfo, MsgBoxStyle.OkOnly, 93, mystringtable)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 93, mystringtable)
 
                 mystringatok = ""
                 Exit Sub
@@ -1355,7 +1355,7 @@ Partial Public Class BpControl
         test = IncrementsText
         Dim mystringtable() As String = {test}
 
-        Select Case MsgBoxLingua(rm, rmMsg, cultureInfo, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 66, mystringtable)
+        Select Case Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 66, mystringtable)
             Case MsgBoxResult.No
                 incremento_cancellato = False
                 Return incremento_cancellato

@@ -81,23 +81,23 @@ Partial Public Class FrmELFSymbolsCheck
         Using TAB_ListaBruta As New DataTable("ListaBruta")
             With TAB_ListaBruta
                 Dc_ListaBruta = AggiungiCampo("Used", ENUM_TYPECODE.String_, Nothing)
-                Dc_ListaBruta.Caption = CoreTools.CoreModule.GetLocalizedText("frmELFSymbolsCheck", "TXT112", Nothing)
+                Dc_ListaBruta.Caption = GetLangItem("frmELFSymbolsCheck", "TXT112", Nothing)
                 .Columns.Add(Dc_ListaBruta)
 
                 Dc_ListaBruta = AggiungiCampo("FactoryName", ENUM_TYPECODE.String_, Nothing)
-                Dc_ListaBruta.Caption = CoreTools.CoreModule.GetLocalizedText("frmELFSymbolsCheck", "TXT100", Nothing)
+                Dc_ListaBruta.Caption = GetLangItem("frmELFSymbolsCheck", "TXT100", Nothing)
                 .Columns.Add(Dc_ListaBruta)
 
                 Dc_ListaBruta = AggiungiCampo("Address", ENUM_TYPECODE.String_, Nothing)
-                Dc_ListaBruta.Caption = CoreTools.CoreModule.GetLocalizedText("frmELFSymbolsCheck", "TXT101", Nothing)
+                Dc_ListaBruta.Caption = GetLangItem("frmELFSymbolsCheck", "TXT101", Nothing)
                 .Columns.Add(Dc_ListaBruta)
 
                 Dc_ListaBruta = AggiungiCampo("NByte", ENUM_TYPECODE.Byte_, Nothing)
-                Dc_ListaBruta.Caption = CoreTools.CoreModule.GetLocalizedText("frmELFSymbolsCheck", "TXT102", Nothing)
+                Dc_ListaBruta.Caption = GetLangItem("frmELFSymbolsCheck", "TXT102", Nothing)
                 .Columns.Add(Dc_ListaBruta)
 
                 Dc_ListaBruta = AggiungiCampo("ELFVarType", ENUM_TYPECODE.String_, Nothing)
-                Dc_ListaBruta.Caption = CoreTools.CoreModule.GetLocalizedText("frmELFSymbolsCheck", "TXT103", Nothing)
+                Dc_ListaBruta.Caption = GetLangItem("frmELFSymbolsCheck", "TXT103", Nothing)
                 .Columns.Add(Dc_ListaBruta)
 
                 If Chiave <> "" Then

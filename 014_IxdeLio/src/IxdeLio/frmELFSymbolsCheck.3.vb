@@ -38,24 +38,24 @@ Partial Public Class FrmELFSymbolsCheck
             Using ListaBruta As New DataTable("ListaBruta")
                 Dim nuovacolonna As DataColumn
                 nuovacolonna = CalneZa.CommonModuleAC.AggiungiCampo("Used", 10, Nothing)
-                nuovacolonna.Caption = TranslateAC("frmELFSymbolsCheck", "TXT112", Nothing)
+                nuovacolonna.Caption = GetLangItem("frmELFSymbolsCheck", "TXT112", Nothing)
                 ListaBruta.Columns.Add(nuovacolonna)
 
 
                 nuovacolonna = CalneZa.CommonModuleAC.AggiungiCampo("FactoryName", 10, Nothing)
-                nuovacolonna.Caption = TranslateAC("frmELFSymbolsCheck", "TXT100", Nothing)
+                nuovacolonna.Caption = GetLangItem("frmELFSymbolsCheck", "TXT100", Nothing)
                 ListaBruta.Columns.Add(nuovacolonna)
 
                 nuovacolonna = CalneZa.CommonModuleAC.AggiungiCampo("Address", 10, Nothing)
-                nuovacolonna.Caption = TranslateAC("frmELFSymbolsCheck", "TXT101", Nothing)
+                nuovacolonna.Caption = GetLangItem("frmELFSymbolsCheck", "TXT101", Nothing)
                 ListaBruta.Columns.Add(nuovacolonna)
 
                 nuovacolonna = CalneZa.CommonModuleAC.AggiungiCampo("NByte", 4, Nothing)
-                nuovacolonna.Caption = TranslateAC("frmELFSymbolsCheck", "TXT102", Nothing)
+                nuovacolonna.Caption = GetLangItem("frmELFSymbolsCheck", "TXT102", Nothing)
                 ListaBruta.Columns.Add(nuovacolonna)
 
                 nuovacolonna = CalneZa.CommonModuleAC.AggiungiCampo("ELFVarType", 10, Nothing)
-                nuovacolonna.Caption = TranslateAC("frmELFSymbolsCheck", "TXT103", Nothing)
+                nuovacolonna.Caption = GetLangItem("frmELFSymbolsCheck", "TXT103", Nothing)
                 ListaBruta.Columns.Add(nuovacolonna)
 
                 If Prefisso <> "" Then
@@ -219,32 +219,32 @@ Partial Public Class FrmELFSymbolsCheck
             Using listacompleta As New DataTable("ListaCompleta")
                 Dim nuovacolonna As DataColumn
                 nuovacolonna = CalneZa.CommonModuleAC.AggiungiCampo("Used", 10, Nothing)
-                nuovacolonna.Caption = TranslateAC("frmELFSymbolsCheck", "TXT112", Nothing)
+                nuovacolonna.Caption = GetLangItem("frmELFSymbolsCheck", "TXT112", Nothing)
                 listacompleta.Columns.Add(nuovacolonna)
 
                 nuovacolonna = CalneZa.CommonModuleAC.AggiungiCampo("FactoryName", 10, Nothing)
-                nuovacolonna.Caption = TranslateAC("frmELFSymbolsCheck", "TXT100", Nothing)
+                nuovacolonna.Caption = GetLangItem("frmELFSymbolsCheck", "TXT100", Nothing)
                 listacompleta.Columns.Add(nuovacolonna)
 
                 nuovacolonna = CalneZa.CommonModuleAC.AggiungiCampo("Address", 10, Nothing)
-                nuovacolonna.Caption = TranslateAC("frmELFSymbolsCheck", "TXT101", Nothing)
+                nuovacolonna.Caption = GetLangItem("frmELFSymbolsCheck", "TXT101", Nothing)
                 listacompleta.Columns.Add(nuovacolonna)
 
                 nuovacolonna = CalneZa.CommonModuleAC.AggiungiCampo("NByte", 4, Nothing)
-                nuovacolonna.Caption = TranslateAC("frmELFSymbolsCheck", "TXT102", Nothing)
+                nuovacolonna.Caption = GetLangItem("frmELFSymbolsCheck", "TXT102", Nothing)
                 listacompleta.Columns.Add(nuovacolonna)
 
 
                 nuovacolonna = CalneZa.CommonModuleAC.AggiungiCampo(Structured_Colonna_VAR_ArrayElementsCount, 4, Nothing)
-                nuovacolonna.Caption = TranslateAC("frmELFSymbolsCheck", "TXT106", Nothing)
+                nuovacolonna.Caption = GetLangItem("frmELFSymbolsCheck", "TXT106", Nothing)
                 listacompleta.Columns.Add(nuovacolonna)
 
                 nuovacolonna = CalneZa.CommonModuleAC.AggiungiCampo("ELFVarType", 10, Nothing)
-                nuovacolonna.Caption = TranslateAC("frmELFSymbolsCheck", "TXT103", Nothing)
+                nuovacolonna.Caption = GetLangItem("frmELFSymbolsCheck", "TXT103", Nothing)
                 listacompleta.Columns.Add(nuovacolonna)
 
                 nuovacolonna = CalneZa.CommonModuleAC.AggiungiCampo(Structured_Colonna_VAR_lastElement, 10, Nothing)
-                nuovacolonna.Caption = TranslateAC("frmELFSymbolsCheck", "TXT104", Nothing)
+                nuovacolonna.Caption = GetLangItem("frmELFSymbolsCheck", "TXT104", Nothing)
                 listacompleta.Columns.Add(nuovacolonna)
 
 

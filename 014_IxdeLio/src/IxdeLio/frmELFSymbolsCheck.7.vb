@@ -92,14 +92,14 @@ Partial Public Class FrmELFSymbolsCheck
             ColPosition = ColPosition + 1
         End If
 
-        elfcheckgrid.Columns.Add("FactoryName", MLHSC.Translate("frmELFSymbolsCheck", "CO_FACTORYNAME", Nothing))
+        elfcheckgrid.Columns.Add("FactoryName", GetLangItem("frmELFSymbolsCheck", "CO_FACTORYNAME", Nothing))
         elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).DataPropertyName = "FactoryName"
         elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).ReadOnly = True
         elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).DisplayIndex = ColPosition
         ColPosition = ColPosition + 1
 
         If SelectedCalibrationTypeName.Columns.Contains("Address") Then
-            elfcheckgrid.Columns.Add("Address", MLHSC.Translate("frmELFSymbolsCheck", "CO_ADDRESS", Nothing))
+            elfcheckgrid.Columns.Add("Address", GetLangItem("frmELFSymbolsCheck", "CO_ADDRESS", Nothing))
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).DataPropertyName = "Address"
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).ReadOnly = True
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).Visible = True
@@ -108,7 +108,7 @@ Partial Public Class FrmELFSymbolsCheck
         End If
 
         If SelectedCalibrationTypeName.Columns.Contains("NByte") Then
-            elfcheckgrid.Columns.Add("NByte", MLHSC.Translate("frmELFSymbolsCheck", "CO_NBYTE", Nothing))
+            elfcheckgrid.Columns.Add("NByte", GetLangItem("frmELFSymbolsCheck", "CO_NBYTE", Nothing))
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).DataPropertyName = "NByte"
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).ReadOnly = True
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).Visible = True
@@ -117,21 +117,21 @@ Partial Public Class FrmELFSymbolsCheck
         End If
 
         If SelectedCalibrationTypeName.Columns.Contains("OffsetByte") Then
-            elfcheckgrid.Columns.Add("OffsetByte", MLHSC.Translate("frmELFSymbolsCheck", "CO_OFFSETBYTE", Nothing))
+            elfcheckgrid.Columns.Add("OffsetByte", GetLangItem("frmELFSymbolsCheck", "CO_OFFSETBYTE", Nothing))
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).DataPropertyName = "OffsetByte"
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).ReadOnly = True
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).Visible = False
         End If
 
         If SelectedCalibrationTypeName.Columns.Contains("NByteSingleValue") Then
-            elfcheckgrid.Columns.Add("NByteSingleValue", MLHSC.Translate("frmELFSymbolsCheck", "CO_NBYTESINGLEVALUE", Nothing))
+            elfcheckgrid.Columns.Add("NByteSingleValue", GetLangItem("frmELFSymbolsCheck", "CO_NBYTESINGLEVALUE", Nothing))
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).DataPropertyName = "NByteSingleValue"
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).ReadOnly = True
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).Visible = False
         End If
 
         If SelectedCalibrationTypeName.Columns.Contains("Signed") Then
-            elfcheckgrid.Columns.Add("Signed", MLHSC.Translate("frmELFSymbolsCheck", "CO_SIGNED", Nothing))
+            elfcheckgrid.Columns.Add("Signed", GetLangItem("frmELFSymbolsCheck", "CO_SIGNED", Nothing))
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).DataPropertyName = "Signed"
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).ReadOnly = True
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).Visible = True
@@ -154,7 +154,7 @@ Partial Public Class FrmELFSymbolsCheck
                 elfcheckgrid.Columns.Add(nomecol, nomecol)
                 elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).DataPropertyName = nomecol
                 elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).ReadOnly = True
-                elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).HeaderText = MLHSC.Translate("frmELFSymbolsCheck", "CO_DESCRIPTION", Nothing)
+                elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).HeaderText = GetLangItem("frmELFSymbolsCheck", "CO_DESCRIPTION", Nothing)
                 ' Of the description columns, only the one for the selected language is shown and
                 ' given a display position.
                 elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).Visible = ii = LanguageSelected
@@ -173,7 +173,7 @@ Partial Public Class FrmELFSymbolsCheck
         Next ii
 
         If SelectedCalibrationTypeName.Columns.Contains("UseMaxSize") Then
-            elfcheckgrid.Columns.Add("UseMaxSize", MLHSC.Translate("frmELFSymbolsCheck", "CO_USEMAXSIZE", Nothing))
+            elfcheckgrid.Columns.Add("UseMaxSize", GetLangItem("frmELFSymbolsCheck", "CO_USEMAXSIZE", Nothing))
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).DataPropertyName = "UseMaxSize"
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).ReadOnly = True
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).Visible = True
@@ -327,7 +327,7 @@ TROVATO:
 
 
         ' Eliminare le varibili ELF quando sono in errore
-        If MsgBoxMultiLanguage(MessageSource, MessageLanguage, MessageCaption, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 4, ListaErrori) = MsgBoxResult.Yes Then
+        If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 4, ListaErrori) = MsgBoxResult.Yes Then
 
             Cursor.Current = Cursors.WaitCursor
             CurrentTableGrid.Enabled = False
@@ -374,7 +374,7 @@ TROVATO:
                 ReDim ListaErrori(0)
                 ListaErrori(0) = Join(NameList.ToArray, ", ")
 
-                MsgBoxMultiLanguage(MessageSource, MessageLanguage, MessageCaption, MsgBoxStyle.OkOnly, 94, ListaErrori)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 94, ListaErrori)
             End If
 
 
@@ -382,7 +382,7 @@ TROVATO:
 
                 ' Message 96 is shown with no arguments when no row was deleted.
                 ReDim ListaErrori(-1)
-                MsgBoxMultiLanguage(MessageSource, MessageLanguage, MessageCaption, MsgBoxStyle.OkOnly, 96, ListaErrori)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 96, ListaErrori)
 
             Else
 

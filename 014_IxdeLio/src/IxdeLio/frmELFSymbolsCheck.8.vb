@@ -50,7 +50,7 @@ ActualDeviceEdited, ActualPURText,
         If Not CheckDev() Then ShowStructuredVariablesasArrays = False
 
         EvneZa.Carico_lingua_form(ActualLanguageCode, pathActualLanguageCode, lista, "frmListaOggettiELF", True)
-        lista.Text = LinguaNomeOggetto("frmDeviceEditor", "LISTTITLE_SYMBOLS_COLLECTION", Nothing)
+        lista.Text = GetLangItem("frmDeviceEditor", "LISTTITLE_SYMBOLS_COLLECTION", Nothing)
         lista.My_ShowAllExistingItems = ShowAllExistingItems
         lista.My_CompleteArrays = completearrays
         lista.My_ShowStaticVariables = showstaticvariables
@@ -82,31 +82,31 @@ ActualDeviceEdited, ActualPURText,
         ' Nine columns are shown. Index 0 holds the data column name and index 1 its header text.
         ReDim lista.My_ElfColumnsToShow(8, 1)
         lista.My_ElfColumnsToShow(0, 0) = "_isUsed"
-        lista.My_ElfColumnsToShow(0, 1) = LinguaNomeOggetto("frmELFSymbolsCheck", "TXT112", Nothing)
+        lista.My_ElfColumnsToShow(0, 1) = GetLangItem("frmELFSymbolsCheck", "TXT112", Nothing)
 
         lista.My_ElfColumnsToShow(1, 0) = "Livello"
         lista.My_ElfColumnsToShow(1, 1) = "-"
 
         lista.My_ElfColumnsToShow(2, 0) = "Static"
-        lista.My_ElfColumnsToShow(2, 1) = LinguaNomeOggetto("frmELFSymbolsCheck", "TXT107", Nothing)
+        lista.My_ElfColumnsToShow(2, 1) = GetLangItem("frmELFSymbolsCheck", "TXT107", Nothing)
 
         lista.My_ElfColumnsToShow(3, 0) = "Module"
-        lista.My_ElfColumnsToShow(3, 1) = LinguaNomeOggetto("frmELFSymbolsCheck", "TXT110", Nothing)
+        lista.My_ElfColumnsToShow(3, 1) = GetLangItem("frmELFSymbolsCheck", "TXT110", Nothing)
 
         lista.My_ElfColumnsToShow(4, 0) = "Function"
-        lista.My_ElfColumnsToShow(4, 1) = LinguaNomeOggetto("frmELFSymbolsCheck", "TXT111", Nothing)
+        lista.My_ElfColumnsToShow(4, 1) = GetLangItem("frmELFSymbolsCheck", "TXT111", Nothing)
 
         lista.My_ElfColumnsToShow(5, 0) = "Name"
-        lista.My_ElfColumnsToShow(5, 1) = LinguaNomeOggetto("frmELFSymbolsCheck", "TXT100", Nothing)
+        lista.My_ElfColumnsToShow(5, 1) = GetLangItem("frmELFSymbolsCheck", "TXT100", Nothing)
 
         lista.My_ElfColumnsToShow(6, 0) = "Address"
-        lista.My_ElfColumnsToShow(6, 1) = LinguaNomeOggetto("frmELFSymbolsCheck", "TXT101", Nothing)
+        lista.My_ElfColumnsToShow(6, 1) = GetLangItem("frmELFSymbolsCheck", "TXT101", Nothing)
 
         lista.My_ElfColumnsToShow(7, 0) = "Size"
-        lista.My_ElfColumnsToShow(7, 1) = LinguaNomeOggetto("frmELFSymbolsCheck", "TXT102", Nothing)
+        lista.My_ElfColumnsToShow(7, 1) = GetLangItem("frmELFSymbolsCheck", "TXT102", Nothing)
 
         lista.My_ElfColumnsToShow(8, 0) = "StructuredVariables"
-        lista.My_ElfColumnsToShow(8, 1) = LinguaNomeOggetto("frmELFSymbolsCheck", "TXT113", Nothing)
+        lista.My_ElfColumnsToShow(8, 1) = GetLangItem("frmELFSymbolsCheck", "TXT113", Nothing)
 
         Cursor.Current = Cursors.WaitCursor
 

@@ -211,7 +211,7 @@ Partial Friend Class frmDeviceEditor
             ELFValidationGroup.Visible = True
 
             ' The button text names the opposite mode, the one a click switches to.
-            ButtonElfOriented.Text = GetSerializedMessage(Me.Name, "BUTTON_SWITCH_TO_NOELF", Nothing)
+            ButtonElfOriented.Text = GetLangItem(Me.Name, "BUTTON_SWITCH_TO_NOELF", Nothing)
 
         Else
             'Rimozione della gestione della ELF
@@ -225,7 +225,7 @@ Partial Friend Class frmDeviceEditor
             ELFValidationGroup.Visible = False
 
 
-            ButtonElfOriented.Text = GetSerializedMessage(Me.Name, "BUTTON_SWITCH_TO_ELFORIENTED", Nothing)
+            ButtonElfOriented.Text = GetLangItem(Me.Name, "BUTTON_SWITCH_TO_ELFORIENTED", Nothing)
         End If
         'if in the devide are disabled a lot of feaures we can'r create nemonic channels
         If IsELFOriented Then
@@ -291,7 +291,7 @@ Partial Friend Class frmDeviceEditor
             If CBool(ChannelGlobalDS.Tables("Microchip").Rows(0)("MC_LSBMSB")) <> LSBMSB.Checked Then
                 ' DefaultButton2 makes "No" the default answer, so the tables are only reordered
                 ' on an explicit "Yes".
-                If MessaggioDialogo(LanguageMessagesFolder, LanguageMessagesFile, CurrentLanguage, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 56, Nothing) = MsgBoxResult.Yes Then
+                If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 56, Nothing) = MsgBoxResult.Yes Then
                     ChannelGlobalDS.Tables("Microchip").Rows(0)("MC_LSBMSB") = LSBMSB.Checked
                     ReOrderTheTables(CurrentSpecificSourceTabCanIndex, QuantiSonoLeEtichettechecON)
                     ValidazioneAutomatica()
@@ -310,7 +310,7 @@ Partial Friend Class frmDeviceEditor
         ' A description containing "|" is rejected and the prompt is shown again. Cancelling
         ' leaves the current text unchanged.
         Do
-            _NomeND = InputBoxDialogo(LanguageMessagesFolder, LanguageMessagesFile, CurrentLanguage, 23, _words, DescrizioneDiTabCan.Text, "", escape, False)
+            _NomeND = InputBoxDialogo(LanguageMessagesFolder, LanguageMessagesFile, SharedVars.Extern_LinguaSel, 23, _words, DescrizioneDiTabCan.Text, "", escape, False)
             If escape = True Then
                 Exit Sub
             End If

@@ -76,7 +76,7 @@ Partial Friend Class frmDeviceEditor
             ' it does anything.
             If ((KernelCombo.SelectedIndex = 0) And (o3Gxkr0IjStCC3rjNF9N.Kr90Oyc5l0T(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ).NewKernel)) Then
                 If (DeviceDataSet.Tables.Contains("PrgProgrammerHeader")) Then
-                    If (KCTrng0oT2dj3udaLT40.g6H0oBlha6s(yiBvCJ0OoY60rL7fBEW7.S6n0OfXtITd, yiBvCJ0OoY60rL7fBEW7.pZo0OZtVnpc, i1QITa0qpm6hgLV7AUhX.GuU0qzERBY4, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 7, Nothing) = MsgBoxResult.Yes) Then
+                    If (Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 7, Nothing) = MsgBoxResult.Yes) Then
                         DeviceDataSet.Tables.Remove("PrgProgrammerHeader")
                         Dim MyEnabler As Boolean
                         e6Zir00q5SUYc05bjEtu.HKB0qqLlROo(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ, MyEnabler)
@@ -96,7 +96,7 @@ Partial Friend Class frmDeviceEditor
                     ' When the combo is disabled the change did not come from the user, so no
                     ' prompt is shown and the header is created as if Yes were chosen.
                     If Me.KernelCombo.Enabled = True Then
-                        myresultrefresh = KCTrng0oT2dj3udaLT40.g6H0oBlha6s(yiBvCJ0OoY60rL7fBEW7.S6n0OfXtITd, yiBvCJ0OoY60rL7fBEW7.pZo0OZtVnpc, i1QITa0qpm6hgLV7AUhX.GuU0qzERBY4, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 6, Nothing)
+                        myresultrefresh = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 6, Nothing)
                     End If
                     If (myresultrefresh = MsgBoxResult.Yes) Then
 
@@ -213,8 +213,8 @@ Partial Friend Class frmDeviceEditor
         End Select
         Select Case PysLine
             Case "CAN"
-                LabelIndcanbaseLabel_ECU_PC.Text = ibl0mWbKHUw("frmDeviceEditor", "LABEL_M_CANBASEADDRESS_ECUTOPC", Nothing)
-                LabelIndcanbaseLabel_PC_ECU.Text = ibl0mWbKHUw("frmDeviceEditor", "LABEL_M_CANBASEADDRESS_PCTOECU", Nothing)
+                LabelIndcanbaseLabel_ECU_PC.Text = GetLangItem("frmDeviceEditor", "LABEL_M_CANBASEADDRESS_ECUTOPC", Nothing)
+                LabelIndcanbaseLabel_PC_ECU.Text = GetLangItem("frmDeviceEditor", "LABEL_M_CANBASEADDRESS_PCTOECU", Nothing)
                 LabelBitrateApp.Visible = True
                 BitRateApp.Visible = True
                 LayoutExtendedID_App.Visible = True
@@ -230,8 +230,8 @@ Partial Friend Class frmDeviceEditor
                 If (BitRateApp.SelectedIndex = 4) Then
                     BitRateApp.SelectedIndex = 3
                 End If
-                LabelIndcanbaseLabel_ECU_PC.Text = ibl0mWbKHUw("frmDeviceEditor", "LABEL_M_KBASEADDRESS_ECUTOPC", Nothing)
-                LabelIndcanbaseLabel_PC_ECU.Text = ibl0mWbKHUw("frmDeviceEditor", "LABEL_M_KBASEADDRESS_PCTOECU", Nothing)
+                LabelIndcanbaseLabel_ECU_PC.Text = GetLangItem("frmDeviceEditor", "LABEL_M_KBASEADDRESS_ECUTOPC", Nothing)
+                LabelIndcanbaseLabel_PC_ECU.Text = GetLangItem("frmDeviceEditor", "LABEL_M_KBASEADDRESS_PCTOECU", Nothing)
                 LabelBitrateApp.Visible = True
                 BitRateApp.Visible = True
 
@@ -243,8 +243,8 @@ Partial Friend Class frmDeviceEditor
 
             Case "ETHERNET"
                 ' Ethernet reuses the CAN address labels.
-                LabelIndcanbaseLabel_ECU_PC.Text = ibl0mWbKHUw("frmDeviceEditor", "LABEL_M_CANBASEADDRESS_ECUTOPC", Nothing)
-                LabelIndcanbaseLabel_PC_ECU.Text = ibl0mWbKHUw("frmDeviceEditor", "LABEL_M_CANBASEADDRESS_PCTOECU", Nothing)
+                LabelIndcanbaseLabel_ECU_PC.Text = GetLangItem("frmDeviceEditor", "LABEL_M_CANBASEADDRESS_ECUTOPC", Nothing)
+                LabelIndcanbaseLabel_PC_ECU.Text = GetLangItem("frmDeviceEditor", "LABEL_M_CANBASEADDRESS_PCTOECU", Nothing)
                 LabelBitrateApp.Visible = False
                 BitRateApp.Visible = False
 
@@ -292,8 +292,8 @@ Partial Friend Class frmDeviceEditor
         End Select
         Select Case PysLine
             Case "CAN"
-                LabelIndcanbaseLabel_ECU_PC_K.Text = ibl0mWbKHUw("frmDeviceEditor", "LABEL_M_CANBASEADDRESS_ECUTOPC", Nothing)
-                LabelIndcanbaseLabel_PC_ECU_K.Text = ibl0mWbKHUw("frmDeviceEditor", "LABEL_M_CANBASEADDRESS_PCTOECU", Nothing)
+                LabelIndcanbaseLabel_ECU_PC_K.Text = GetLangItem("frmDeviceEditor", "LABEL_M_CANBASEADDRESS_ECUTOPC", Nothing)
+                LabelIndcanbaseLabel_PC_ECU_K.Text = GetLangItem("frmDeviceEditor", "LABEL_M_CANBASEADDRESS_PCTOECU", Nothing)
                 LabelBitrateKernel.Visible = True
                 BitRateKer.Visible = True
                 LayoutExtendedID_Kernel.Visible = True
@@ -307,8 +307,8 @@ Partial Friend Class frmDeviceEditor
                 If (BitRateKer.SelectedIndex = 4) Then
                     BitRateKer.SelectedIndex = 3
                 End If
-                LabelIndcanbaseLabel_ECU_PC_K.Text = ibl0mWbKHUw("frmDeviceEditor", "LABEL_M_KBASEADDRESS_ECUTOPC", Nothing)
-                LabelIndcanbaseLabel_PC_ECU_K.Text = ibl0mWbKHUw("frmDeviceEditor", "LABEL_M_KBASEADDRESS_PCTOECU", Nothing)
+                LabelIndcanbaseLabel_ECU_PC_K.Text = GetLangItem("frmDeviceEditor", "LABEL_M_KBASEADDRESS_ECUTOPC", Nothing)
+                LabelIndcanbaseLabel_PC_ECU_K.Text = GetLangItem("frmDeviceEditor", "LABEL_M_KBASEADDRESS_PCTOECU", Nothing)
                 LabelBitrateKernel.Visible = True
                 BitRateKer.Visible = True
 
@@ -319,8 +319,8 @@ Partial Friend Class frmDeviceEditor
                 LayoutExtendedID_Kernel.Visible = False
 
             Case "ETHERNET"
-                LabelIndcanbaseLabel_ECU_PC_K.Text = ibl0mWbKHUw("frmDeviceEditor", "LABEL_M_CANBASEADDRESS_ECUTOPC", Nothing)
-                LabelIndcanbaseLabel_PC_ECU_K.Text = ibl0mWbKHUw("frmDeviceEditor", "LABEL_M_CANBASEADDRESS_PCTOECU", Nothing)
+                LabelIndcanbaseLabel_ECU_PC_K.Text = GetLangItem("frmDeviceEditor", "LABEL_M_CANBASEADDRESS_ECUTOPC", Nothing)
+                LabelIndcanbaseLabel_PC_ECU_K.Text = GetLangItem("frmDeviceEditor", "LABEL_M_CANBASEADDRESS_PCTOECU", Nothing)
                 LabelBitrateKernel.Visible = False
                 BitRateKer.Visible = False
 

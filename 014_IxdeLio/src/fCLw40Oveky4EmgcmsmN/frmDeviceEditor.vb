@@ -107,7 +107,7 @@ Partial Friend Class frmDeviceEditor
             ss(0) = DeviceDataSet.DataSetName
             ss(1) = DeviceDbManager.GetDevice_BaseNameFromDeviceDatabaseIndex(IndexDevice)
 
-            CommonUtilityModule.MessageBox(MessageTable, MessageTableName, CurrentLanguage, MsgBoxStyle.OkOnly, 38, ss)
+            Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 38, ss)
             ' The name from the database index always wins over the name stored in the file.
             DeviceDataSet.DataSetName = DeviceDbManager.GetDevice_BaseNameFromDeviceDatabaseIndex(IndexDevice)
             AziendaDeviceModified(True)
@@ -684,7 +684,7 @@ Partial Friend Class frmDeviceEditor
             ' missing.
             If AutomaticValidation = True Then
                 If ValidationMessageEnabled = True Then
-                    CommonUtilityModule.MessageBox(MessageTable, MessageTableName, CurrentLanguage, MsgBoxStyle.OkOnly, 64, New String() {Elf_Name(StringModule.StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName"))})
+                    Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 64, New String() {Elf_Name(StringModule.StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName"))})
                 End If
             End If
 
@@ -694,7 +694,7 @@ Partial Friend Class frmDeviceEditor
                 ' Devices whose ELFData row asks for automatic validation are validated without a
                 ' prompt. Otherwise message 20 asks first.
                 If Not CBool(DeviceDataSet.Tables("ELFData").Rows(0).Item("AutomaticValidation")) Then
-                    risp = CommonUtilityModule.MessageBox(MessageTable, MessageTableName, CurrentLanguage, MsgBoxStyle.YesNo, 20, {""})
+                    risp = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 20, {""})
                 Else
                     risp = MsgBoxResult.Yes
                 End If
@@ -722,7 +722,7 @@ Partial Friend Class frmDeviceEditor
                     ' Message 43 is shown only when validation itself introduced the changes.
                     If Not DeviceHasChanged And (DeviceDataSet.HasChanges Or HasPendingModifications()) Then
                         Dim ss(-1) As String
-                        CommonUtilityModule.MessageBox(MessageTable, MessageTableName, CurrentLanguage, MsgBoxStyle.OkOnly, 43, ss)
+                        Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 43, ss)
                         FixedInternalNameModified = True
                     End If
                     ' Save is offered only when load-time corrections or validation left something
@@ -757,7 +757,7 @@ Partial Friend Class frmDeviceEditor
                     'inserimento tasti traduzioni'
                     Dim ss(0) As String
                     ss(0) = ""
-                    CommonUtilityModule.MessageBox(MessageTable, MessageTableName, CurrentLanguage, MsgBoxStyle.OkOnly, 32, ss)
+                    Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 32, ss)
                 End If
                 'FINE inserimento tasti traduzioni'
                 HideMapItem()
