@@ -190,7 +190,7 @@ Partial Public Class ArrayContainerControl
         ' match; this handler never switches it off.
         If Not OggettiCondivisi.AutoValidation Then
             OggettiCondivisi.AutoValidation = True
-            MainFormProjectExplorerBar.AutomaticValidationIsEnabled.Checked = OggettiCondivisi.AutoValidation
+            frmDeviceEditor.AutomaticValidationIsEnabled.Checked = OggettiCondivisi.AutoValidation
         End If
 
         Select Case _codTipo

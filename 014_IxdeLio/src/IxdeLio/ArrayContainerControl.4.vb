@@ -97,7 +97,7 @@ Partial Public Class ArrayContainerControl
                                             ' Each shape pairs its loading recordset with the
                                             ' InfoDB table of the same kind, here
                                             ' CalibrationSharedAxes.
-                                            ComboTypeChangedField(ArrayGlobals.LoadingSharedAxesRecordset, DeviceGlobals.InfoDB.Tables("CalibrationSharedAxes"))
+                                            ComboTypeChangedField(ArrayGlobals.LoadingSharedAxesRecordset, DeviceDataSet.Tables("CalibrationSharedAxes"))
 
                                         Case 1
                                             AggiornaTipoInListaArray()
@@ -155,7 +155,7 @@ Partial Public Class ArrayContainerControl
                                             HighlightChangedField(ArrayGlobals.CalibrationArrayRecordset)
                                             SpinEditChangedField(ArrayGlobals.CalibrationArrayRecordset)
                                             RicalcolaSize()
-                                            ComboTypeChangedField(ArrayGlobals.LoadingCurvesRecordset, DeviceGlobals.InfoDB.Tables("CalibrationCurves"))
+                                            ComboTypeChangedField(ArrayGlobals.LoadingCurvesRecordset, DeviceDataSet.Tables("CalibrationCurves"))
 
                                         Case 2
                                             AggiornaTipoInListaArray()
@@ -184,7 +184,7 @@ Partial Public Class ArrayContainerControl
                                             HighlightChangedField(ArrayGlobals.BreakPoint2_MapRecordset)
                                             SpinEditChangedField(ArrayGlobals.BreakPoint2_MapRecordset)
                                             RicalcolaSize()
-                                            ComboTypeChangedField(ArrayGlobals.LoadingMapsRecordset, DeviceGlobals.InfoDB.Tables("CalibrationMaps"))
+                                            ComboTypeChangedField(ArrayGlobals.LoadingMapsRecordset, DeviceDataSet.Tables("CalibrationMaps"))
 
                                         Case 3
                                             AggiornaTipoInListaArray()
@@ -216,7 +216,7 @@ Partial Public Class ArrayContainerControl
                                             HighlightChangedField(ArrayGlobals.BreakPoint3_CuboidRecordset)
                                             SpinEditChangedField(ArrayGlobals.BreakPoint3_CuboidRecordset)
                                             RicalcolaSize()
-                                            ComboTypeChangedField(ArrayGlobals.LoadingCuboidsRecordset, DeviceGlobals.InfoDB.Tables("CalibrationCuboids"))
+                                            ComboTypeChangedField(ArrayGlobals.LoadingCuboidsRecordset, DeviceDataSet.Tables("CalibrationCuboids"))
 
                                     End Select
 

@@ -51,25 +51,25 @@ Partial Class ArrayContainerControl
         Dim MainProps As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
         ' These keys are the item ids that come back as itemId in the change handler.
         ' Dictionary.Add throws on a duplicate key, so each id is used once per group.
-        MainProps.Add(0, New ValnoTix.Types.propertyItem("FactoryName", GetLangItem("frmDeviceEditor", "LABEL_CH_FACTORYNAME", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing))
-        MainProps.Add(30, New ValnoTix.Types.propertyItem("Type", GetLangItem("frmDeviceEditor", "LABEL_C_TYPE", Nothing), PROPERTYCONTROL_ITEMTYPE.LISTBOX, Nothing, Nothing, TypeNameList))
-        MainProps.Add(1, New ValnoTix.Types.propertyItem("Address", GetLangItem("frmDeviceEditor", "LABEL_CH_ADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.HEXADECIMAL, Nothing, Nothing, Nothing, False, NOT_USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(0, New ValnoTix.Types.propertyItem("FactoryName", GetLangItem("frmDeviceEditor", "LABEL_CH_FACTORYNAME", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(30, New ValnoTix.Types.propertyItem("Type", GetLangItem("frmDeviceEditor", "LABEL_C_TYPE", Nothing), PROPERTYCONTROL_ITEMTYPE.COMBOBOX, Nothing, Nothing, TypeNameList))
+        MainProps.Add(1, New ValnoTix.Types.propertyItem("Address", GetLangItem("frmDeviceEditor", "LABEL_CH_ADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, False, NOT_USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
         Dim MinV As Double
         Dim MaxV As Double
         ' The offset is bounded from 0 to &H7FFFFFFF (2147483647), the largest positive 32-bit
         ' value.
-        MainProps.Add(3, New ValnoTix.Types.propertyItem("OffsetByte", GetLangItem("frmDeviceEditor", "LABEL_C_OFFSETBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing, -1, 0, &H7FFFFFFFL))
+        MainProps.Add(3, New ValnoTix.Types.propertyItem("OffsetByte", GetLangItem("frmDeviceEditor", "LABEL_C_OFFSETBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing, -1, 0, &H7FFFFFFFL))
         ' The byte count starts at 1, so a zero-length array falls outside the range.
         MinV = 1
         MaxV = &H7FFFFFFFL
-        MainProps.Add(5, New ValnoTix.Types.propertyItem("NByte", GetLangItem("frmDeviceEditor", "LABEL_C_NBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing, -1, MinV, MaxV))
-        MainProps.Add(7, New ValnoTix.Types.propertyItem("UseMaxSize", GetLangItem("frmDeviceEditor", "LABEL_X_USEMAXSIZE", Nothing), PROPERTYCONTROL_ITEMTYPE.BOOL, Nothing, Nothing, Nothing, False, NOT_USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
-        MainProps.Add(8, New ValnoTix.Types.propertyItem("Signed", GetLangItem("frmDeviceEditor", "LABEL_CH_SIGNED", Nothing), PROPERTYCONTROL_ITEMTYPE.BOOL, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing))
-        MainProps.Add(9, New ValnoTix.Types.propertyItem("Float", GetLangItem("frmDeviceEditor", "LABEL_CH_FLOAT", Nothing), PROPERTYCONTROL_ITEMTYPE.BOOL, Nothing, Nothing, Nothing, False, NOT_USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
-        MainProps.Add(12, New ValnoTix.Types.propertyItem("NByteSingleValue", GetLangItem("frmDeviceEditor", "LABEL_C_NBYTESINGLEVALUE", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING, Nothing, Nothing, Nothing, False, True, ArrayBar.EnabledControlForeColor, Nothing))
-        MainProps.Add(10, New ValnoTix.Types.propertyItem("EquiSpaced", GetLangItem("frmDeviceEditor", "LABEL_C_EQUISPACED", Nothing), PROPERTYCONTROL_ITEMTYPE.BOOL))
+        MainProps.Add(5, New ValnoTix.Types.propertyItem("NByte", GetLangItem("frmDeviceEditor", "LABEL_C_NBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing, -1, MinV, MaxV))
+        MainProps.Add(7, New ValnoTix.Types.propertyItem("UseMaxSize", GetLangItem("frmDeviceEditor", "LABEL_X_USEMAXSIZE", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, NOT_USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(8, New ValnoTix.Types.propertyItem("Signed", GetLangItem("frmDeviceEditor", "LABEL_CH_SIGNED", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(9, New ValnoTix.Types.propertyItem("Float", GetLangItem("frmDeviceEditor", "LABEL_CH_FLOAT", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, NOT_USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(12, New ValnoTix.Types.propertyItem("NByteSingleValue", GetLangItem("frmDeviceEditor", "LABEL_C_NBYTESINGLEVALUE", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, False, True, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(10, New ValnoTix.Types.propertyItem("EquiSpaced", GetLangItem("frmDeviceEditor", "LABEL_C_EQUISPACED", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX))
 
-        MainProps.Add(11, New ValnoTix.Types.propertyItem("", GetLangItem("frmDeviceEditor", "LABEL_C_THEORETICALSIZE", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING, Nothing, Nothing, Nothing, False, True, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(11, New ValnoTix.Types.propertyItem("", GetLangItem("frmDeviceEditor", "LABEL_C_THEORETICALSIZE", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, False, True, ArrayBar.EnabledControlForeColor, Nothing))
 
         'Name
         AvailableGroups.Add(0, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_MAINPROPERTYGROUP", Nothing), MainProps, True, True))
@@ -79,21 +79,21 @@ Partial Class ArrayContainerControl
         ' The column name follows the current language number: Str gives a leading space for
         ' non-negative numbers and Trim removes it, so Lingua = 2 reads and writes column
         ' "VarNameL2".
-        NameProps.Add(15, New ValnoTix.Types.propertyItem("VarNameL" & Trim(Str(Lingua)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING))
+        NameProps.Add(15, New ValnoTix.Types.propertyItem("VarNameL" & Trim(Str(Lingua)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT))
 
-        NameProps.Add(16, New ValnoTix.Types.propertyItem("DescL" & Trim(Str(Lingua)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING))
+        NameProps.Add(16, New ValnoTix.Types.propertyItem("DescL" & Trim(Str(Lingua)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT))
 
-        NameProps.Add(17, New ValnoTix.Types.propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), PROPERTYCONTROL_ITEMTYPE.STRING, Nothing, "", Nothing, USED_IN_ELF, USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
+        NameProps.Add(17, New ValnoTix.Types.propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, "", Nothing, USED_IN_ELF, USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
 
-        NameProps.Add(18, New ValnoTix.Types.propertyItem("ASAP3UsesELFAddress", GetLangItem("frmDeviceEditor", "LABEL_C_ASAP3USESELFADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.BOOL, Nothing, Nothing, Nothing, USED_IN_ELF, USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
+        NameProps.Add(18, New ValnoTix.Types.propertyItem("ASAP3UsesELFAddress", GetLangItem("frmDeviceEditor", "LABEL_C_ASAP3USESELFADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, USED_IN_ELF, USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
         'Name
         AvailableGroups.Add(1, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NAMESPROPERTYGROUP", Nothing), NameProps, True, True))
 
         '****************EV*********************************
         Dim EVProps As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
         ' The item is shown only when both NOT_USED_IN_ELF and ASAP2_EXPORT_ENABLED hold.
-        EVProps.Add(60, New ValnoTix.Types.propertyItem("Exportable", GetLangItem("frmDeviceEditor", "LABEL_C_EXPORTTOASAP2", Nothing), PROPERTYCONTROL_ITEMTYPE.BOOL, Nothing, Nothing, Nothing, True, NOT_USED_IN_ELF And ASAP2_EXPORT_ENABLED))
-        EVProps.Add(61, New ValnoTix.Types.propertyItem("Open", GetLangItem("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing), PROPERTYCONTROL_ITEMTYPE.BOOL, Nothing, Nothing, Nothing, True, True, Nothing, Nothing, -1, Double.NaN, Double.NaN, GetLangItem("ToolTip", "OPENVARIABLE", Nothing)))
+        EVProps.Add(60, New ValnoTix.Types.propertyItem("Exportable", GetLangItem("frmDeviceEditor", "LABEL_C_EXPORTTOASAP2", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, True, NOT_USED_IN_ELF And ASAP2_EXPORT_ENABLED))
+        EVProps.Add(61, New ValnoTix.Types.propertyItem("Open", GetLangItem("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, True, True, Nothing, Nothing, -1, Double.NaN, Double.NaN, GetLangItem("ToolTip", "OPENVARIABLE", Nothing)))
 
         'Name
         AvailableGroups.Add(6, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_EVPROPERTYGROUP", Nothing), EVProps, True, True))
@@ -105,7 +105,7 @@ Partial Class ArrayContainerControl
         txtMulti.Font = New Font(txtMulti.Font.FontFamily, txtMulti.Font.Size * ArrayBar.FontScale)
         ' The value is ten times the scaled font size. An 8.25 pt font at scale 1 gives CInt(82.5)
         ' = 82, since CInt rounds halves to even.
-        NotesProps.Add(70, New ValnoTix.Types.propertyItem("Notes", GetLangItem("frmDeviceEditor", "LABEL_C_NOTES", Nothing), PROPERTYCONTROL_ITEMTYPE.LONGTEXT, txtMulti, Nothing, Nothing, True, True, Nothing, Nothing, CInt(txtMulti.Font.Size * 10)))
+        NotesProps.Add(70, New ValnoTix.Types.propertyItem("Notes", GetLangItem("frmDeviceEditor", "LABEL_C_NOTES", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, txtMulti, Nothing, Nothing, True, True, Nothing, Nothing, CInt(txtMulti.Font.Size * 10)))
 
         'Name
         AvailableGroups.Add(7, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NOTESGROUP", Nothing), NotesProps, True, True))
@@ -148,7 +148,7 @@ Partial Class ArrayContainerControl
                 ' the bar without reaching the record.
                 If item.Name <> "" And item.Enabled Then
                     Select Case item.PropertyItemType
-                        Case PROPERTYCONTROL_ITEMTYPE.LONGTEXT
+                        Case PROPERTYCONTROL_ITEMTYPE.TEXT
                             Select Case item.Name
                                 Case "Notes"
                                     ' Notes is the only long-text item written back.
@@ -158,7 +158,7 @@ Partial Class ArrayContainerControl
                                         ProjectChange = True
                                     End If
                             End Select
-                        Case PROPERTYCONTROL_ITEMTYPE.LISTBOX
+                        Case PROPERTYCONTROL_ITEMTYPE.COMBOBOX
                             Select Case item.Name
                                 Case "Type"
                                     Dim newID As Integer = TypeListbox_TO_ID(CStr(ValueToSend))
@@ -179,7 +179,7 @@ Partial Class ArrayContainerControl
                                     End If
                             End Select
 
-                        Case PROPERTYCONTROL_ITEMTYPE.STRING
+                        Case PROPERTYCONTROL_ITEMTYPE.TEXT
 
                             Dim NewString As String = CStr(ValueToSend)
                             ' The bar shows the new string only when the record accepted a change.
@@ -189,7 +189,7 @@ Partial Class ArrayContainerControl
                                 ProjectChange = True
                             End If
 
-                        Case PROPERTYCONTROL_ITEMTYPE.BOOL
+                        Case PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX
 
                             Dim newValue As Boolean = CBool(ValueToSend)
                             ' Convert.ToBoolean throws InvalidCastException on DBNull, so this
@@ -206,8 +206,8 @@ Partial Class ArrayContainerControl
                                 ProjectChange = True
                             End If
 
-                        Case PROPERTYCONTROL_ITEMTYPE.DOUBLE
-                        Case PROPERTYCONTROL_ITEMTYPE.LONG
+                        Case PROPERTYCONTROL_ITEMTYPE.TEXT
+                        Case PROPERTYCONTROL_ITEMTYPE.TEXT
                     End Select
                     ' This is set only when a value really changed, so the record check, address
                     ' and size check and grid refresh run once per real edit. CambiaRecordSecco

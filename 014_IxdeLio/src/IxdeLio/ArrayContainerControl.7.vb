@@ -76,7 +76,7 @@ Partial Public Class ArrayContainerControl
                     i_curr = elenco(i)
                     ' This takes table row positions to match grid row positions. A row already
                     ' marked Deleted is skipped so it is not deleted twice.
-                    If Formuladb.Tables(NomeTabella).Rows(i_curr).RowState <> DataRowState.Deleted Then
+                    If DeviceDataSet.Tables(NomeTabella).Rows(i_curr).RowState <> DataRowState.Deleted Then
                         Dim Ro As System.Data.DataRow = CType(ARRAY_ALL.Rows(i_curr).DataBoundItem, System.Data.DataRowView).Row
                         Ro.Delete()
                     End If
@@ -84,7 +84,7 @@ Partial Public Class ArrayContainerControl
 
                 ' AcceptChanges commits the deletions, so the rows leave the table and are not
                 ' reported as pending changes.
-                Formuladb.Tables(NomeTabella).AcceptChanges()
+                DeviceDataSet.Tables(NomeTabella).AcceptChanges()
                 Cursor.Current = Windows.Forms.Cursors.Default
 
                 ReadOnly_Array = False
@@ -94,7 +94,7 @@ Partial Public Class ArrayContainerControl
                 Call ChangeCurrentValue(True)
                 Call Aggiorna_Contenuto_Database()
 
-                BindArrayGroups(Me, Formuladb.Tables(NomeTabella).Select("CalibrationTypeID='" & _
+                BindArrayGroups(Me, DeviceDataSet.Tables(NomeTabella).Select("CalibrationTypeID='" & _
                                                       FormuleIniziali.ArrayCalibrationTypeID & _
                                                       "'").Length > 0)
 
@@ -121,19 +121,19 @@ Partial Public Class ArrayContainerControl
 
                 ' The splitter is shown only if at least one remaining row has the array
                 ' calibration type.
-                MainSplitter.Visible = (Formuladb.Tables(NomeTabella).Select("CalibrationTypeID = '" & FormuleIniziali.ArrayCalibrationTypeID & "'").Length > 0)
+                MainSplitter.Visible = (DeviceDataSet.Tables(NomeTabella).Select("CalibrationTypeID = '" & FormuleIniziali.ArrayCalibrationTypeID & "'").Length > 0)
 
                 ' CambiaRecordSecco is skipped when the table is now empty, because there is no
                 ' current record to refresh.
-                If Formuladb.Tables(NomeTabella).Rows.Count > 0 Then
+                If DeviceDataSet.Tables(NomeTabella).Rows.Count > 0 Then
                     CambiaRecordSecco()
                 End If
 
                 ' The child navigators are bound again because the master table changed.
-                Call BindChildToMaster_i(Navigator_CURVE(), Formuladb.Tables("CalibrationCurves"))
-                Call BindChildToMaster_i(Navigator_MAP(), Formuladb.Tables("CalibrationMaps"))
-                Call BindChildToMaster_i(Navigator_CUBOID(), Formuladb.Tables("CalibrationCuboids"))
-                Call BindChildToMaster_i(Navigator_SharedAxes(), Formuladb.Tables("CalibrationSharedAxes"))
+                Call BindChildToMaster_i(Navigator_CURVE(), DeviceDataSet.Tables("CalibrationCurves"))
+                Call BindChildToMaster_i(Navigator_MAP(), DeviceDataSet.Tables("CalibrationMaps"))
+                Call BindChildToMaster_i(Navigator_CUBOID(), DeviceDataSet.Tables("CalibrationCuboids"))
+                Call BindChildToMaster_i(Navigator_SharedAxes(), DeviceDataSet.Tables("CalibrationSharedAxes"))
             End If
         End If
 
@@ -152,7 +152,7 @@ Partial Public Class ArrayContainerControl
         ReadOnly_Array = False
 
 
-        MainSplitter.Visible = (Formuladb.Tables(NomeTabella).Select("CalibrationTypeID = '" & FormuleIniziali.ArrayCalibrationTypeID & "'").Length > 0)
+        MainSplitter.Visible = (DeviceDataSet.Tables(NomeTabella).Select("CalibrationTypeID = '" & FormuleIniziali.ArrayCalibrationTypeID & "'").Length > 0)
 
         Dim Col As DataGridViewColumn
         For Each Col In ARRAY_ALL.Columns
@@ -162,8 +162,8 @@ Partial Public Class ArrayContainerControl
         Next
 
         ' Groups 6 and 7 are enabled only while the table has rows.
-        ArrayBar.ChangeGroup(7, Nothing, (Formuladb.Tables(NomeTabella).Rows.Count > 0), Nothing)
-        ArrayBar.ChangeGroup(6, Nothing, (Formuladb.Tables(NomeTabella).Rows.Count > 0), Nothing)
+        ArrayBar.ChangeGroup(7, Nothing, (DeviceDataSet.Tables(NomeTabella).Rows.Count > 0), Nothing)
+        ArrayBar.ChangeGroup(6, Nothing, (DeviceDataSet.Tables(NomeTabella).Rows.Count > 0), Nothing)
 
     End Sub
 
@@ -378,20 +378,20 @@ Partial Public Class ArrayContainerControl
 
         ' Sorting works on a copy. The live table is then cleared and refilled in sorted order, so
         ' bindings keep the same DataTable object.
-        appoggio = Formuladb.Tables(NomeTabella).Copy()
+        appoggio = DeviceDataSet.Tables(NomeTabella).Copy()
 
-        CopyTables(Formuladb.Tables(NomeTabella), appoggio, "")
+        CopyTables(DeviceDataSet.Tables(NomeTabella), appoggio, "")
 
         SortDataTable(appoggio, s, " ASC")
 
-        Formuladb.Tables(NomeTabella).Clear()
-        CopyTables(appoggio, Formuladb.Tables(NomeTabella), "")
+        DeviceDataSet.Tables(NomeTabella).Clear()
+        CopyTables(appoggio, DeviceDataSet.Tables(NomeTabella), "")
 
 
         Call ChangeCurrentValue(True)
 
         ' AcceptChanges stops the copied-back rows from being treated as newly added.
-        Formuladb.Tables(NomeTabella).AcceptChanges()
+        DeviceDataSet.Tables(NomeTabella).AcceptChanges()
 
         Call Aggiorna_Contenuto_Database()
 

@@ -127,7 +127,7 @@ Partial Public Class ChannelsControl
                             End Select
 
 
-                        Case PROPERTYCONTROL_ITEMTYPE.COMBOBOX_COMMINESSO
+                        Case PROPERTYCONTROL_ITEMTYPE.COMBOBOX
 
                             Select Case itm.Name
 
@@ -152,7 +152,7 @@ Partial Public Class ChannelsControl
                             End Select
 
 
-                        Case PROPERTYCONTROL_ITEMTYPE.TEXTBOX
+                        Case PROPERTYCONTROL_ITEMTYPE.TEXT
 
                             Select Case itm.Name
 
@@ -206,7 +206,7 @@ Partial Public Class ChannelsControl
                                     End If
                             End Select
 
-                        Case PROPERTYCONTROL_ITEMTYPE.CHECKBOX
+                        Case PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX
 
                             Dim WFlagSelected As Boolean
 
@@ -231,9 +231,9 @@ Partial Public Class ChannelsControl
 
                             End If
 
-                        Case PROPERTYCONTROL_ITEMTYPE.BUTTON
+                        Case PROPERTYCONTROL_ITEMTYPE.COMMAND
 
-                        Case PROPERTYCONTROL_ITEMTYPE.TEXTBOXNUMERIC
+                        Case PROPERTYCONTROL_ITEMTYPE.TEXT
 
                     End Select
 

@@ -212,7 +212,7 @@ Partial Public Class ChannelsControl
     If Not bindingEnabled Then Exit Sub
     ' The scalings tab is selected first. If no scaling ID matches the channel, the navigator
     ' position stays where it was.
-    FRM_MAIN.MainTabs.SelectedTab = FRM_MAIN.MainTabs.TabPages("TabPageScalings") ' passa subito alla scheda degli scaling
+    frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageScalings") ' passa subito alla scheda degli scaling
     For RowCount As Integer = 0 To GetScalingsControl().ScalingsNavigator.BindingSource.Count - 1 ' ricerca dello scaling
       Dim Riga As DataRow = CType(GetScalingsControl().ScalingsNavigator.BindingSource.List(RowCount), DataRowView).Row
       If CStr(Riga("ID")) = EstraiCodiceScaling(DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0), "Channel_") Then
@@ -234,7 +234,7 @@ Partial Public Class ChannelsControl
     Dim Title As String() = {CHANNELS_ALL.Columns(ColIndex).HeaderText}
     Dim Rispo As MsgBoxResult = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 5, Title)
     If Rispo = MsgBoxResult.No Then Exit Sub
-    FRM_MAIN.Enabled = False
+    frmDeviceEditor.Enabled = False
     ' The sort works on a copy. The live table is cleared only after the copy is sorted and
     ' renumbered, and the main form stays disabled for the whole swap.
     Dim key As DataTable = DeviceDataSet.Tables("Channels").Copy
@@ -254,7 +254,7 @@ Partial Public Class ChannelsControl
     ' what marks the new order as still to be saved.
     DeviceDataSet.Tables("Channels").AcceptChanges()
     EnableDisableControls()
-    FRM_MAIN.Enabled = True
+    frmDeviceEditor.Enabled = True
   End Sub
 
   Private Sub CHANNELS_ALL_CellEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles CHANNELS_ALL.CellEnter

@@ -22,11 +22,11 @@ Partial Public Class ChannelsControl
     ''' </summary>
     Private Sub PulsanteAbilitazionePulsantiCanale(ByVal e As Integer)
 
-        If DB.GetDBO.dbDefaultDirectory.Tables("Channels").Rows.Count > 0 Then
+        If DeviceDataSet.Tables("Channels").Rows.Count > 0 Then
 
             If Not DB.GetDBO.CanaliCambiatiNonConfermati Then
 
-                If e <> DB.GetDBO.dbDefaultDirectory.Tables("Channels").Rows.Count - 1 Then
+                If e <> DeviceDataSet.Tables("Channels").Rows.Count - 1 Then
 
                     ChannelsNavigator.ChannelsNavigator_DeleteItem.Enabled = False
 
@@ -72,18 +72,18 @@ Partial Public Class ChannelsControl
 
         ' These are the zero-based indices of the first and last new rows, for example 5 existing
         ' rows plus 3 added gives rows 5 to 7.
-        linedacopiare = DB.GetDBO.dbDefaultDirectory.Tables("Channels").Rows.Count
-        linedacopiare2 = DB.GetDBO.dbDefaultDirectory.Tables("Channels").Rows.Count + CInt(Val(InputValue)) - 1
+        linedacopiare = DeviceDataSet.Tables("Channels").Rows.Count
+        linedacopiare2 = DeviceDataSet.Tables("Channels").Rows.Count + CInt(Val(InputValue)) - 1
 
         Dim ii As Integer
         Dim nuovoIndice As Integer
         For ii = 1 To CInt(Val(InputValue))
-            nuovoIndice = ChannelsFunctions.NewRowChannels(DB.GetDBO.dbDefaultDirectory.Tables("Channels"), "", "", "", "", "", 1, 1, "", "", 0, 0.0, "", 0, 1, False, 0, True, "", False, False, False, False)
+            nuovoIndice = ChannelsFunctions.NewRowChannels(DeviceDataSet.Tables("Channels"), "", "", "", "", "", 1, 1, "", "", 0, 0.0, "", 0, 1, False, 0, True, "", False, False, False, False)
         Next
 
 
         ' New rows are selected only if the table already had channels before this call.
-        If DB.GetDBO.dbDefaultDirectory.Tables("Channels").Rows.Count - Val(InputValue) > 0 Then
+        If DeviceDataSet.Tables("Channels").Rows.Count - Val(InputValue) > 0 Then
 
             ChannelsNavigator.CHANNELS_ALL.ClearSelection()
             For i As Integer = linedacopiare To linedacopiare2
@@ -105,7 +105,7 @@ Partial Public Class ChannelsControl
         CorreggiRappresentazioneVerticalScrollBarDataGridView(ChannelsNavigator.CHANNELS_ALL)
         ' Moves to the last channel, which is the last added one; the scrollbar fix runs before
         ' and after the move.
-        If DB.GetDBO.dbDefaultDirectory.Tables("Channels").Rows.Count > 0 Then MoveToRecordDB(DB.GetDBO.dbDefaultDirectory.Tables("Channels").Rows.Count - 1, False)
+        If DeviceDataSet.Tables("Channels").Rows.Count > 0 Then MoveToRecordDB(DeviceDataSet.Tables("Channels").Rows.Count - 1, False)
         CorreggiRappresentazioneVerticalScrollBarDataGridView(ChannelsNavigator.CHANNELS_ALL)
 
         PulsanteAbilitazionePulsantiCanale(GetCurrentChannelRowIndexBase0(ChannelsNavigator.CHANNELS_ALL))
@@ -119,7 +119,7 @@ Partial Public Class ChannelsControl
 
     Private Sub DeleteRowFromChannels()
 
-        If DB.GetDBO.dbDefaultDirectory.Tables("Channels").Rows.Count > 0 Then
+        If DeviceDataSet.Tables("Channels").Rows.Count > 0 Then
 
             Dim lockstatus As Boolean
 
@@ -127,7 +127,7 @@ Partial Public Class ChannelsControl
 
                 ' Outside the unconfirmed-changes mode only the last channel may be deleted; any
                 ' other row shows message 29 and returns before the edit flag is set.
-                If ChannelsNavigator.IndiceRecordCanaleCorrenteBase0 <> DB.GetDBO.dbDefaultDirectory.Tables("Channels").Rows.Count - 1 Then
+                If ChannelsNavigator.IndiceRecordCanaleCorrenteBase0 <> DeviceDataSet.Tables("Channels").Rows.Count - 1 Then
 
                     Dim MessageStrings() As String = {""}
                     Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 29, MessageStrings)
@@ -186,7 +186,7 @@ Partial Public Class ChannelsControl
                         Dim value As Integer = lista(i)
 
 
-                        If Not DB.GetDBO.dbDefaultDirectory.Tables("Channels").Rows(value).RowState = DataRowState.Deleted Then
+                        If Not DeviceDataSet.Tables("Channels").Rows(value).RowState = DataRowState.Deleted Then
                             Dim row As DataRow = CType(ChannelsNavigator.CHANNELS_ALL.Rows(value).DataBoundItem, DataRowView).Row
                             row.Delete()
 
@@ -195,7 +195,7 @@ Partial Public Class ChannelsControl
 
                     Next
                     ' Committing removes the rows marked Deleted from the table.
-                    DB.GetDBO.dbDefaultDirectory.Tables("Channels").AcceptChanges()
+                    DeviceDataSet.Tables("Channels").AcceptChanges()
 
                 End If
 
@@ -203,13 +203,13 @@ Partial Public Class ChannelsControl
 
 
             ChannelsNavigator.Visible = False
-            If DB.GetDBO.dbDefaultDirectory.Tables("Channels").Columns.Contains("TabAdr") Then
+            If DeviceDataSet.Tables("Channels").Columns.Contains("TabAdr") Then
                 Dim newTabAdr As Integer = -1
                 lockstatus = SospendiEventiCanali(True)
 
                 ' Committing first, with channel events suspended, removes deleted rows so that
                 ' row positions run from 0 without gaps.
-                DB.GetDBO.dbDefaultDirectory.Tables("Channels").AcceptChanges()
+                DeviceDataSet.Tables("Channels").AcceptChanges()
 
                 SospendiEventiCanali(lockstatus)
 
@@ -217,11 +217,11 @@ Partial Public Class ChannelsControl
                 AggiornaBindingCanali(True)
                 ' TabAdr is set to the row position, for example channels 0 to 4 with 2 deleted
                 ' become 0 to 3; a value is written only where it differs.
-                For i As Integer = 0 To DB.GetDBO.dbDefaultDirectory.Tables("Channels").Rows.Count - 1
+                For i As Integer = 0 To DeviceDataSet.Tables("Channels").Rows.Count - 1
 
-                    If Not (CInt(DB.GetDBO.dbDefaultDirectory.Tables("Channels").Rows(i)("TabAdr")) = i) Then
+                    If Not (CInt(DeviceDataSet.Tables("Channels").Rows(i)("TabAdr")) = i) Then
 
-                        DB.GetDBO.dbDefaultDirectory.Tables("Channels").Rows(i)("TabAdr") = i
+                        DeviceDataSet.Tables("Channels").Rows(i)("TabAdr") = i
 
 
                     End If
@@ -231,7 +231,7 @@ Partial Public Class ChannelsControl
 
             ' SospendiEventiCanali returns the previous state, which is restored after the commit.
             lockstatus = SospendiEventiCanali(True)
-            DB.GetDBO.dbDefaultDirectory.Tables("Channels").AcceptChanges()
+            DeviceDataSet.Tables("Channels").AcceptChanges()
             SospendiEventiCanali(lockstatus)
 
             AggiornaBindingCanali(True)
@@ -257,11 +257,11 @@ Partial Public Class ChannelsControl
 
             ' Keeps the same position if it still exists, otherwise the last channel; an empty
             ' table moves nowhere.
-            If RowNumberInGrid < DB.GetDBO.dbDefaultDirectory.Tables("Channels").Rows.Count Then
+            If RowNumberInGrid < DeviceDataSet.Tables("Channels").Rows.Count Then
                 MoveToRecordDB(RowNumberInGrid, False)
             Else
-                If DB.GetDBO.dbDefaultDirectory.Tables("Channels").Rows.Count > 0 Then
-                    RowNumberInGrid = DB.GetDBO.dbDefaultDirectory.Tables("Channels").Rows.Count - 1
+                If DeviceDataSet.Tables("Channels").Rows.Count > 0 Then
+                    RowNumberInGrid = DeviceDataSet.Tables("Channels").Rows.Count - 1
                     MoveToRecordDB(RowNumberInGrid, False)
 
                 End If

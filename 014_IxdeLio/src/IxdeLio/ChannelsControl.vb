@@ -127,19 +127,19 @@ Partial Public Class ChannelsControl
         Dim MainGroupItemsDictionary As New Dictionary(Of Integer, propertyItem)
 
         With MainGroupItemsDictionary
-            .Add(0, New propertyItem("FactoryName", GetLangItem("frmDeviceEditor", "LABEL_CH_FACTORYNAME", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, String.Empty, Nothing, Not ModalitaAvanzata, True, ChannelsBar.EnabledControlForeColor))
+            .Add(0, New propertyItem("FactoryName", GetLangItem("frmDeviceEditor", "LABEL_CH_FACTORYNAME", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, String.Empty, Nothing, Not ModalitaAvanzata, True, ChannelsBar.EnabledControlForeColor))
             ' Address and TabAdr get opposite values in the same argument slot. Exactly one of the
             ' two gets True, depending on ModalitaAvanzata.
-            .Add(1, New propertyItem("Address", GetLangItem("frmDeviceEditor", "LABEL_CH_ADDRESS", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LabelBox, Nothing, String.Empty, Nothing, False, ModalitaAvanzata, ChannelsBar.EnabledControlForeColor))
-            .Add(2, New propertyItem("TabAdr", GetLangItem("frmDeviceEditor", "LABEL_CH_INDEX", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LabelBox, Nothing, String.Empty, Nothing, True, Not ModalitaAvanzata, ChannelsBar.EnabledControlForeColor))
+            .Add(1, New propertyItem("Address", GetLangItem("frmDeviceEditor", "LABEL_CH_ADDRESS", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, String.Empty, Nothing, False, ModalitaAvanzata, ChannelsBar.EnabledControlForeColor))
+            .Add(2, New propertyItem("TabAdr", GetLangItem("frmDeviceEditor", "LABEL_CH_INDEX", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, String.Empty, Nothing, True, Not ModalitaAvanzata, ChannelsBar.EnabledControlForeColor))
             ' These bounds are passed to the NByte item as its minimum and maximum, limiting the
             ' value to 1 through 255.
             Dim minA As Double = 1
             Dim maxA As Double = 255
-            .Add(5, New propertyItem("NByte", GetLangItem("frmDeviceEditor", "LABEL_CH_NBYTE", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, String.Empty, Nothing, Not ModalitaAvanzata, True, ChannelsBar.EnabledControlForeColor, , , minA, maxA))
-            .Add(7, New propertyItem("UseMaxSize", GetLangItem("frmDeviceEditor", "LABEL_X_USEMAXSIZE", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False, Nothing, True))
-            .Add(8, New propertyItem("Signed", GetLangItem("frmDeviceEditor", "LABEL_CH_SIGNED", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False, Nothing, False, ModalitaAvanzata))
-            .Add(9, New propertyItem("Float", GetLangItem("frmDeviceEditor", "LABEL_CH_FLOAT", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False, Nothing, False, ModalitaAvanzata))
+            .Add(5, New propertyItem("NByte", GetLangItem("frmDeviceEditor", "LABEL_CH_NBYTE", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, String.Empty, Nothing, Not ModalitaAvanzata, True, ChannelsBar.EnabledControlForeColor, , , minA, maxA))
+            .Add(7, New propertyItem("UseMaxSize", GetLangItem("frmDeviceEditor", "LABEL_X_USEMAXSIZE", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, False, Nothing, True))
+            .Add(8, New propertyItem("Signed", GetLangItem("frmDeviceEditor", "LABEL_CH_SIGNED", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, False, Nothing, False, ModalitaAvanzata))
+            .Add(9, New propertyItem("Float", GetLangItem("frmDeviceEditor", "LABEL_CH_FLOAT", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, False, Nothing, False, ModalitaAvanzata))
             NewGroups.Add(0, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_MAINPROPERTYGROUP", Nothing), MainGroupItemsDictionary))
         End With
 
@@ -148,9 +148,9 @@ Partial Public Class ChannelsControl
         With NamesGroupItemsDictionary
             ' Str puts a leading space before a non-negative number, so Trim is required. For
             ' example, language 2 gives "VarNameL2", not "VarNameL 2".
-            .Add(15, New propertyItem("VarNameL" & Trim(Str(CurrentLanguage_Channel)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox))
-            .Add(16, New propertyItem("DescL" & Trim(Str(CurrentLanguage_Channel)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox))
-            .Add(17, New propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, String.Empty, Nothing, Asap3Abilitato, Asap3Abilitato))
+            .Add(15, New propertyItem("VarNameL" & Trim(Str(CurrentLanguage_Channel)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TEXT))
+            .Add(16, New propertyItem("DescL" & Trim(Str(CurrentLanguage_Channel)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TEXT))
+            .Add(17, New propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, String.Empty, Nothing, Asap3Abilitato, Asap3Abilitato))
             NewGroups.Add(1, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NAMESPROPERTYGROUP", Nothing), NamesGroupItemsDictionary))
         End With
 
@@ -176,13 +176,13 @@ Partial Public Class ChannelsControl
         ToolTip1.SetToolTip(ScalingIDSearchBar.Select, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_SCALING_LIST", Nothing))
 
         With EngGroupItemsDictionary
-            .Add(20, New propertyItem("Channel_ScalingID", GetLangItem("frmDeviceEditor", "LABEL_CH_SCALINGID", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CustomControl, ScalingIDSearchBar, Nothing))
-            .Add(21, New propertyItem("Min", GetLangItem("frmDeviceEditor", "LABEL_CH_MINVAL", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LabelBox, Nothing, String.Empty, Nothing, False, True, ChannelsBar.EnabledControlForeColor))
-            .Add(22, New propertyItem("MinGraph", GetLangItem("frmDeviceEditor", "LABEL_CH_MINCUST", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox))
-            .Add(23, New propertyItem("CanDatiDefault_Scalato", GetLangItem("frmDeviceEditor", "TXT27", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox))
-            .Add(24, New propertyItem("WriteDefaultValueIfDisabled", GetLangItem("frmDeviceEditor", "LABEL_CH_WRITEDEFAULTVALUEIFDISABLED", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False))
-            .Add(25, New propertyItem("MaxGraph", GetLangItem("frmDeviceEditor", "LABEL_CH_MAXCUST", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox))
-            .Add(26, New propertyItem("Max", GetLangItem("frmDeviceEditor", "LABEL_CH_MAXVAL", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LabelBox, Nothing, String.Empty, Nothing, False, True, ChannelsBar.EnabledControlForeColor))
+            .Add(20, New propertyItem("Channel_ScalingID", GetLangItem("frmDeviceEditor", "LABEL_CH_SCALINGID", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CUSTOM, ScalingIDSearchBar, Nothing))
+            .Add(21, New propertyItem("Min", GetLangItem("frmDeviceEditor", "LABEL_CH_MINVAL", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, String.Empty, Nothing, False, True, ChannelsBar.EnabledControlForeColor))
+            .Add(22, New propertyItem("MinGraph", GetLangItem("frmDeviceEditor", "LABEL_CH_MINCUST", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TEXT))
+            .Add(23, New propertyItem("CanDatiDefault_Scalato", GetLangItem("frmDeviceEditor", "TXT27", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TEXT))
+            .Add(24, New propertyItem("WriteDefaultValueIfDisabled", GetLangItem("frmDeviceEditor", "LABEL_CH_WRITEDEFAULTVALUEIFDISABLED", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, False))
+            .Add(25, New propertyItem("MaxGraph", GetLangItem("frmDeviceEditor", "LABEL_CH_MAXCUST", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TEXT))
+            .Add(26, New propertyItem("Max", GetLangItem("frmDeviceEditor", "LABEL_CH_MAXVAL", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, String.Empty, Nothing, False, True, ChannelsBar.EnabledControlForeColor))
             NewGroups.Add(2, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_ENGPROPERTYGROUP", Nothing), EngGroupItemsDictionary))
         End With
 
@@ -191,19 +191,19 @@ Partial Public Class ChannelsControl
         With UIGroupItemsDictionary
             ' Each drop-down receives the list instance itself, so lists filled above must be
             ' complete before this point.
-            .Add(30, New propertyItem("SelDataType", GetLangItem("frmDeviceEditor", "TXT26", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox_DropDown, Nothing, String.Empty, ListaTipiDatoBase0))
-            .Add(32, New propertyItem("SelConvType", GetLangItem("frmDeviceEditor", "TXT28", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox_DropDown, Nothing, String.Empty, ListaConversioniBase0))
+            .Add(30, New propertyItem("SelDataType", GetLangItem("frmDeviceEditor", "TXT26", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.COMBOBOX, Nothing, String.Empty, ListaTipiDatoBase0))
+            .Add(32, New propertyItem("SelConvType", GetLangItem("frmDeviceEditor", "TXT28", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.COMBOBOX, Nothing, String.Empty, ListaConversioniBase0))
             .Add(33, New propertyItem("Format", GetLangItem("frmDeviceEditor", "TXT24", Nothing)))
             .Add(34, New propertyItem("Unit", GetLangItem("frmDeviceEditor", "TXT25", Nothing)))
-            .Add(35, New propertyItem("ListaCorrezioni", GetLangItem("frmDeviceEditor", "LABEL_CH_CORRECTION", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox_DropDown, Nothing, String.Empty, ListaCorrezioniBase0))
+            .Add(35, New propertyItem("ListaCorrezioni", GetLangItem("frmDeviceEditor", "LABEL_CH_CORRECTION", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.COMBOBOX, Nothing, String.Empty, ListaCorrezioniBase0))
             NewGroups.Add(3, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_UIPROPERTYGROUP", Nothing), UIGroupItemsDictionary))
         End With
 
         Dim DataloggerGroupItemsDictionary As New Dictionary(Of Integer, propertyItem)
 
         With DataloggerGroupItemsDictionary
-            .Add(40, New propertyItem("Logger", GetLangItem("frmDeviceEditor", "LABEL_CH_DATALOGGERENABLE", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False))
-            .Add(41, New propertyItem("LoggerNBytes", GetLangItem("frmDeviceEditor", "TXT31", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TextBox_DropDown, Nothing, String.Empty, NByte_Channel_Preload))
+            .Add(40, New propertyItem("Logger", GetLangItem("frmDeviceEditor", "LABEL_CH_DATALOGGERENABLE", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, False))
+            .Add(41, New propertyItem("LoggerNBytes", GetLangItem("frmDeviceEditor", "TXT31", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.COMBOBOX, Nothing, String.Empty, NByte_Channel_Preload))
             NewGroups.Add(4, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_DATALOGGERPROPERTYGROUP", Nothing), DataloggerGroupItemsDictionary))
         End With
 
@@ -212,22 +212,22 @@ Partial Public Class ChannelsControl
         With OnlineGroupItemsDictionary
             ' The three online entries have no column name and share the teal background with
             ' white text.
-            .Add(50, New propertyItem(String.Empty, GetLangItem("frmDeviceEditor", "TXT4", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LabelBox, Nothing, String.Empty, Nothing, False, True, Color.White, Color.FromArgb(255, 0, 128, 128)))
-            .Add(51, New propertyItem(String.Empty, GetLangItem("frmDeviceEditor", "TXT14", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LabelBox, Nothing, String.Empty, Nothing, False, True, Color.White, Color.FromArgb(255, 0, 128, 128)))
-            .Add(52, New propertyItem(String.Empty, GetLangItem("frmDeviceEditor", "TXT18", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LabelBox, Nothing, String.Empty, Nothing, False, True, Color.White, Color.FromArgb(255, 0, 128, 128)))
-            .Add(53, New propertyItem(String.Empty, String.Empty, Types.PROPERTYCONTROL_ITEMTYPE.ImageButton, Nothing, GetLangItem("frmDeviceEditor", "CMD15", Nothing), Nothing, True, True))
+            .Add(50, New propertyItem(String.Empty, GetLangItem("frmDeviceEditor", "TXT4", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, String.Empty, Nothing, False, True, Color.White, Color.FromArgb(255, 0, 128, 128)))
+            .Add(51, New propertyItem(String.Empty, GetLangItem("frmDeviceEditor", "TXT14", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, String.Empty, Nothing, False, True, Color.White, Color.FromArgb(255, 0, 128, 128)))
+            .Add(52, New propertyItem(String.Empty, GetLangItem("frmDeviceEditor", "TXT18", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, String.Empty, Nothing, False, True, Color.White, Color.FromArgb(255, 0, 128, 128)))
+            .Add(53, New propertyItem(String.Empty, String.Empty, Types.PROPERTYCONTROL_ITEMTYPE.COMMAND, Nothing, GetLangItem("frmDeviceEditor", "CMD15", Nothing), Nothing, True, True))
             NewGroups.Add(5, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_ONLINEPROPERTYGROUP", Nothing), OnlineGroupItemsDictionary))
         End With
 
         Dim EVGroupItemsDictionary As New Dictionary(Of Integer, propertyItem)
 
         With EVGroupItemsDictionary
-            .Add(60, New propertyItem("Exportable", GetLangItem("frmDeviceEditor", "LABEL_C_EXPORTTOASAP2", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False))
-            .Add(61, New propertyItem("Open", GetLangItem("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False, Nothing, True, True, , , , , , GetLangItem("ToolTip", "OPENVARIABLE", Nothing)))
+            .Add(60, New propertyItem("Exportable", GetLangItem("frmDeviceEditor", "LABEL_C_EXPORTTOASAP2", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, False))
+            .Add(61, New propertyItem("Open", GetLangItem("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, False, Nothing, True, True, , , , , , GetLangItem("ToolTip", "OPENVARIABLE", Nothing)))
             ' Both conditions are evaluated because And does not short-circuit. So the "Channels"
             ' table must exist in DeviceDataSet even when COMPANY_007 is False, or the Columns
             ' lookup fails on Nothing.
-            .Add(62, New propertyItem("Oscilloscope", GetLangItem("frmDeviceEditor", "LABEL_C_OSCILLOSCOPE", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, False, Nothing, True, COMPANY_007 And DeviceDataSet.Tables("Channels").Columns.Contains("Oscilloscope")))
+            .Add(62, New propertyItem("Oscilloscope", GetLangItem("frmDeviceEditor", "LABEL_C_OSCILLOSCOPE", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, False, Nothing, True, COMPANY_007 And DeviceDataSet.Tables("Channels").Columns.Contains("Oscilloscope")))
             NewGroups.Add(6, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_EVPROPERTYGROUP", Nothing), EVGroupItemsDictionary))
         End With
 
@@ -238,7 +238,7 @@ Partial Public Class ChannelsControl
         End With
         ' The final argument is ten times the scaled font size. For example, a 9-point font at
         ' scale 1.0 gives 90.
-        NOTESGroupItemsDictionary.Add(70, New propertyItem("Notes", GetLangItem("frmDeviceEditor", "LABEL_C_NOTES", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CustomControl, NotesTextBOX, String.Empty, Nothing, True, True, Nothing, Nothing, NotesTextBOX.Font.Size * 10))
+        NOTESGroupItemsDictionary.Add(70, New propertyItem("Notes", GetLangItem("frmDeviceEditor", "LABEL_C_NOTES", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.CUSTOM, NotesTextBOX, String.Empty, Nothing, True, True, Nothing, Nothing, NotesTextBOX.Font.Size * 10))
         NewGroups.Add(7, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NOTESGROUP", Nothing), NOTESGroupItemsDictionary))
 
         ChannelsBar.AddGroups(NewGroups)

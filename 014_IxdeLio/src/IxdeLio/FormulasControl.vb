@@ -73,7 +73,7 @@ Public Class FormulasControl
             Dim filtro_ric As String
             Cursor.Current = Cursors.WaitCursor
             Dim dt As DataTable
-            For Each dt In DEV_TABLE.Tables
+            For Each dt In DeviceDataSet.Tables
                 If dt.TableName <> "CalibrationFormulas" Then
                     If dt.TableName.Contains("Calibration") Then
                         If dt.Columns.Contains("Var_FormulaID") Then
@@ -129,7 +129,7 @@ Public Class FormulasControl
             Next
 
             filtro_ric = "ID='" & cur_nome_Formula & "'"
-            Dim RowsLocked() As DataRow = DEV_TABLE.Tables("CalibrationFormulas").Select(filtro_ric)
+            Dim RowsLocked() As DataRow = DeviceDataSet.Tables("CalibrationFormulas").Select(filtro_ric)
             If RowsLocked.Length > 0 Then
                 RowsLocked(0).BeginEdit()
                 RowsLocked(0).Item("ID") = nome_Formula
@@ -150,14 +150,14 @@ Public Class FormulasControl
     ''' </summary>
     Private Sub Formulas_Navigator_Elimina_Click(sender As Object, e As EventArgs) Handles Formulas_Navigator_Elimina.Click
         Dim nomeTabella As String = "CalibrationFormulas"
-        If Not DEV_TABLE.Tables.Contains(nomeTabella) Then Exit Sub
+        If Not DeviceDataSet.Tables.Contains(nomeTabella) Then Exit Sub
         If Formulas_Navigator.BindingSource.List.Count > 0 Then
             Dim row_temp As DataRow = CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row
             Dim Formuladaeliminare As String = CType(row_temp, DataRow).Item("ID")
             Dim CanDelete As Boolean = True
             Dim strcan As String = ""
             Dim listaReferenze As New List(Of RelatedObjectsType)
-            trova_riferimento(DEV_TABLE, Formuladaeliminare, listaReferenze)
+            trova_riferimento(DeviceDataSet, Formuladaeliminare, listaReferenze)
             CanDelete = (listaReferenze.Count = 0)
             If Not CanDelete Then
                 ' Sized to Count - 1 because a VB array bound is the last index. For example, 3
@@ -323,7 +323,7 @@ Public Class FormulasControl
     ''' </summary>
     Private Sub Formulas_Navigator_Aggiungi_Click(sender As Object, e As EventArgs) Handles Formulas_Navigator_Aggiungi.Click
         Dim nomeTabella As String = "CalibrationFormulas"
-        If Not DEV_TABLE.Tables.Contains(nomeTabella) Then Exit Sub
+        If Not DeviceDataSet.Tables.Contains(nomeTabella) Then Exit Sub
         Dim nome_Formula As String
         Dim Formula As String = ""
         Dim InverseFormula As String = ""
@@ -342,15 +342,15 @@ Public Class FormulasControl
                 Exit Do
             End If
         Loop
-        Dim lVarNewRow As DataRow = DEV_TABLE.Tables.Item(nomeTabella).NewRow()
+        Dim lVarNewRow As DataRow = DeviceDataSet.Tables.Item(nomeTabella).NewRow()
         lVarNewRow.Item("ID") = nome_Formula
         lVarNewRow.Item("CalibrationTypeID") = DEVICETYPEID
         lVarNewRow.Item("Formula") = Formula
         lVarNewRow.Item("InverseFormula") = InverseFormula
-        DEV_TABLE.Tables.Item(nomeTabella).Rows.Add(lVarNewRow)
+        DeviceDataSet.Tables.Item(nomeTabella).Rows.Add(lVarNewRow)
         ' Setting Position to the last table index selects the new row only while the binding list
         ' shows table rows in insertion order.
-        g_chartino.Formulas_Navigator.BindingSource.Position = DEV_TABLE.Tables.Item(nomeTabella).Rows.Count - 1
+        g_chartino.Formulas_Navigator.BindingSource.Position = DeviceDataSet.Tables.Item(nomeTabella).Rows.Count - 1
         CaricaPagina(True)
         SetTabellaDirty()
         CambiaRecordSecco()
@@ -395,18 +395,18 @@ Public Class FormulasControl
             trovato = False
             Dim i As Integer
             Dim this_Formula As String
-            For i = 0 To DEV_TABLE.Tables("CalibrationFormulas").Rows.Count - 1
-                this_Formula = DEV_TABLE.Tables("CalibrationFormulas").Rows(i).Item("ID")
-                Dim CalibrationID As String = DEV_TABLE.Tables("CalibrationFormulas").Rows(i).Item("CalibrationTypeID")
+            For i = 0 To DeviceDataSet.Tables("CalibrationFormulas").Rows.Count - 1
+                this_Formula = DeviceDataSet.Tables("CalibrationFormulas").Rows(i).Item("ID")
+                Dim CalibrationID As String = DeviceDataSet.Tables("CalibrationFormulas").Rows(i).Item("CalibrationTypeID")
                 Dim listaReferenze As New List(Of RelatedObjectsType)
                 ' References are searched with the row's own CalibrationTypeID rather than
                 ' DEVICETYPEID.
                 trova_riferimento_formula(this_Formula, CalibrationID, listaReferenze)
                 If listaReferenze.Count = 0 Then
-                    DEV_TABLE.Tables("CalibrationFormulas").Rows(i).Delete()
+                    DeviceDataSet.Tables("CalibrationFormulas").Rows(i).Delete()
                     ' AcceptChanges is called on the whole DEV_TABLE, so every pending change in
                     ' every table is committed here, not only this deletion.
-                    DEV_TABLE.AcceptChanges()
+                    DeviceDataSet.AcceptChanges()
                     CaricaPagina(True)
                     DELETE_COUNTER = True
                     DeletingLog = DeletingLog & vbCrLf & "CalibrationFormulas Delete " & this_Formula
@@ -454,12 +454,12 @@ Public Class FormulasControl
         ' (IsArray=False)". A null Var_FormulaID does not compare equal to '' in this filter.
         Dim selectionString As String = "(CalibrationTypeID='" & DEVICETYPEID & "') AND (Var_ScalingID='" & NOMEFormulaCorrenteInForm() & "') AND (Var_FormulaID='') AND (IsArray=False)"
         AvailableVariables.Items.Clear()
-        For Each externalvar As DataRow In DEV_TABLE.Tables("CalibrationValues").Select(selectionString)
+        For Each externalvar As DataRow In DeviceDataSet.Tables("CalibrationValues").Select(selectionString)
             AvailableVariables.Items.Add(externalvar("FactoryName"))
         Next
         ' The inverse-formula list is filled from the same selection.
         AvailableVariablesI.Items.Clear()
-        For Each externalvar As DataRow In DEV_TABLE.Tables("CalibrationValues").Select(selectionString)
+        For Each externalvar As DataRow In DeviceDataSet.Tables("CalibrationValues").Select(selectionString)
             AvailableVariablesI.Items.Add(externalvar("FactoryName"))
         Next
     End Sub

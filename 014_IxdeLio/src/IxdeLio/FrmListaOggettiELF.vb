@@ -374,13 +374,13 @@ Public Class FrmListaOggettiELF
         MyChannelsHashSet = New Dictionary(Of String, String)
 
         If My_ShowAllExistingItems Then
-            CreateUnorderedKeyCollection(MyChannelsHashSet, SC2DataSet.Tables("Channels"), "FactoryName", False)
-            CreateUnorderedKeyCollection(MyChannelsHashSet, SC2DataSet.Tables("CalibrationLimits"), "FactoryName", False)
-            CreateUnorderedKeyCollection(MyChannelsHashSet, SC2DataSet.Tables("CalibrationValues"), "FactoryName", False)
-            CreateUnorderedKeyCollection(MyChannelsHashSet, SC2DataSet.Tables("CalibrationCurves"), "FactoryName", False)
-            CreateUnorderedKeyCollection(MyChannelsHashSet, SC2DataSet.Tables("CalibrationMaps"), "FactoryName", False)
-            CreateUnorderedKeyCollection(MyChannelsHashSet, SC2DataSet.Tables("CalibrationCuboids"), "FactoryName", False)
-            CreateUnorderedKeyCollection(MyChannelsHashSet, SC2DataSet.Tables("CalibrationSharedAxes"), "FactoryName", False)
+            CreateUnorderedKeyCollection(MyChannelsHashSet, DeviceDataSet.Tables("Channels"), "FactoryName", False)
+            CreateUnorderedKeyCollection(MyChannelsHashSet, DeviceDataSet.Tables("CalibrationLimits"), "FactoryName", False)
+            CreateUnorderedKeyCollection(MyChannelsHashSet, DeviceDataSet.Tables("CalibrationValues"), "FactoryName", False)
+            CreateUnorderedKeyCollection(MyChannelsHashSet, DeviceDataSet.Tables("CalibrationCurves"), "FactoryName", False)
+            CreateUnorderedKeyCollection(MyChannelsHashSet, DeviceDataSet.Tables("CalibrationMaps"), "FactoryName", False)
+            CreateUnorderedKeyCollection(MyChannelsHashSet, DeviceDataSet.Tables("CalibrationCuboids"), "FactoryName", False)
+            CreateUnorderedKeyCollection(MyChannelsHashSet, DeviceDataSet.Tables("CalibrationSharedAxes"), "FactoryName", False)
         Else
             CreateUnorderedKeyCollection(MyChannelsHashSet, ELFSC2File, "FactoryName", False)
         End If

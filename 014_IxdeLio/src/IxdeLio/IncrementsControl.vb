@@ -22,7 +22,7 @@ Public Class IncrementsControl
     Private Sub Increments_Navigator_Aggiungi_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Increments_Navigator_Aggiungi.Click
         Dim IncrementsTable As String = "Increments"
         ' Without the Increments table there is nowhere to add the row.
-        If dataGlobal.Tables.Contains(IncrementsTable) = False Then Exit Sub
+        If DeviceDataSet.Tables.Contains(IncrementsTable) = False Then Exit Sub
 
         Dim nuovoID As String
         Dim minimo As Double = 0
@@ -31,7 +31,7 @@ Public Class IncrementsControl
         Dim perc_min As Double = 0.5
         Dim perc_max As Double = 5
         nuovoID = NomeUnivocoIncremento(1, minimo, massimo, perc_min, perc_max)
-        Dim nuovaRiga As DataRow = dataGlobal.Tables(IncrementsTable).NewRow
+        Dim nuovaRiga As DataRow = DeviceDataSet.Tables(IncrementsTable).NewRow
         nuovaRiga("ID") = nuovoID
         ' Type 0 is the absolute kind. AssegnaTipoIncremento treats 1 as percentage and any other
         ' value as absolute.
@@ -64,9 +64,9 @@ Public Class IncrementsControl
         End While
         nuovaRiga("ID") = IDIncrement
 
-        dataGlobal.Tables(IncrementsTable).Rows.Add(nuovaRiga)
+        DeviceDataSet.Tables(IncrementsTable).Rows.Add(nuovaRiga)
         ' Count - 1 selects the new row as long as the binding source lists rows in table order.
-        GetIncrementsControl().IncrementsNavigator.BindingSource.Position = dataGlobal.Tables(IncrementsTable).Rows.Count - 1
+        GetIncrementsControl().IncrementsNavigator.BindingSource.Position = DeviceDataSet.Tables(IncrementsTable).Rows.Count - 1
         AggiornaItemsDaRules()
         SetChangedflag(True)
         CommitmodificaFilesuDB_new()
@@ -186,7 +186,7 @@ Public Class IncrementsControl
         System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
 
         'Rinomino in tutte le tabelle
-        For Each Table1 As DataTable In dataGlobal.Tables
+        For Each Table1 As DataTable In DeviceDataSet.Tables
             ' References in other tables are renamed first: any row whose Var_IncrementID equals
             ' the old name takes the new one. The Increments table itself is skipped here and
             ' renamed below.
@@ -207,7 +207,7 @@ Public Class IncrementsControl
         Dim results() As DataRow
         ' Looks the increment up by its old name. If it is no longer there, only the references
         ' above change.
-        results = dataGlobal.Tables("Increments").Select("ID='" + ID_Nome_OLD + "'")
+        results = DeviceDataSet.Tables("Increments").Select("ID='" + ID_Nome_OLD + "'")
         If results.Length > 0 Then
             results(0).BeginEdit()
             results(0).Item("ID") = nome_Increment
@@ -232,7 +232,7 @@ Public Class IncrementsControl
 
     Private Sub Increments_Navigator_Elimina_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Increments_Navigator_Elimina.Click
         Dim IncrementsTable As String = "Increments"
-        If dataGlobal.Tables.Contains(IncrementsTable) = False Then Exit Sub
+        If DeviceDataSet.Tables.Contains(IncrementsTable) = False Then Exit Sub
 
         If IncrementsNavigator.BindingSource.List.Count > 0 Then
             Dim drv As DataRow = CType(IncrementsNavigator.BindingSource.Current, System.Data.DataRowView).Row
@@ -528,15 +528,15 @@ Public Class IncrementsControl
             ' removes the deleted row from Rows at once, so a For loop with the old upper bound
             ' would skip the next row and run past the end. With 10 rows of which 3 are unused,
             ' the Do runs 4 times, and the last pass finds nothing.
-            For k = 0 To dataGlobal.Tables("Increments").Rows.Count - 1
-                Dim str_tupla As String = dataGlobal.Tables("Increments").Rows(k)("ID")
+            For k = 0 To DeviceDataSet.Tables("Increments").Rows.Count - 1
+                Dim str_tupla As String = DeviceDataSet.Tables("Increments").Rows(k)("ID")
                 Dim Elenco_Tuple As New List(Of PunteggioOggetto)
                 Call riempi_oggetti_IncrementID(str_tupla, Elenco_Tuple)
                 If Elenco_Tuple.Count = 0 Then
-                    dataGlobal.Tables("Increments").Rows(k).Delete()
+                    DeviceDataSet.Tables("Increments").Rows(k).Delete()
                     ' AcceptChanges acts on the whole dataset. Every pending added, modified or
                     ' deleted row in every table is marked Unchanged here, not only this deletion.
-                    dataGlobal.AcceptChanges()
+                    DeviceDataSet.AcceptChanges()
                     SetChangedflag(True)
                     Changed_remover = True
                     Changed_remover_cause = Changed_remover_cause + vbCrLf + "Increments Delete " + str_tupla
@@ -574,8 +574,8 @@ Public Class IncrementsControl
                             Dim drv As DataRow = CType(IncrementsNavigator.BindingSource.Current, System.Data.DataRowView).Row
                             Dim IDIncrement As String = drv("ID")
 
-                            For k = 0 To dataGlobal.Tables("Increments").Rows.Count - 1
-                                Dim Increment_ID_tupla As String = dataGlobal.Tables("Increments").Rows(k)("ID")
+                            For k = 0 To DeviceDataSet.Tables("Increments").Rows.Count - 1
+                                Dim Increment_ID_tupla As String = DeviceDataSet.Tables("Increments").Rows(k)("ID")
                                 ' The current increment is left out, so objects cannot be moved
                                 ' onto the increment they already use.
                                 If Increment_ID_tupla <> IDIncrement Then
@@ -619,7 +619,7 @@ Public Class IncrementsControl
             If TableNameInt.Contains("Calibration") Then
                 'ramo calibrazione
                 Dim IndiciInt As Integer = IncrementRelatedObjectsList.Rows(righe).Cells("DimensionIndex").Value
-                Dim table_read As DataTable = dataGlobal.Tables(TableNameInt)
+                Dim table_read As DataTable = DeviceDataSet.Tables(TableNameInt)
                 Select Case IndiciInt
                     Case -1, 0
                         If table_read.Columns.Contains("Var_IncrementID") Then
@@ -680,7 +680,7 @@ Public Class IncrementsControl
             Else
                 'ramo canali
                 If TableNameInt = "Channels" Then
-                    Dim table_read As DataTable = dataGlobal.Tables("Channels")
+                    Dim table_read As DataTable = DeviceDataSet.Tables("Channels")
                     ' Channels are matched on TabAdr, which the grid holds in Offset, filled from
                     ' AddrOff.
                     Dim filteredRows As DataRow() = table_read.Select("TabAdr = " + OffsetAddrInt.ToString + " AND Channel_IncrementID = '" + Initial_ID_Nome + "'")
@@ -690,7 +690,7 @@ Public Class IncrementsControl
                             campo.Item("Channel_IncrementID") = FinalIncrement_name
                             campo.EndEdit()
                             Dim append_rule_item As Boolean = True
-                            SetQuotaItemInizio_Rules(append_rule_item, campo, dataGlobal, False)
+                            SetQuotaItemInizio_Rules(append_rule_item, campo, DeviceDataSet, False)
                             SetChangedflag(True)
                         End If
                     Next

@@ -292,10 +292,10 @@ Partial Public Class Memory_Control
         ' to compare with CheckState (Unchecked 0, Checked 1). The row is written and resynced
         ' only when they differ, so a check change raised by reloading the row does not write it
         ' back again.
-        If Math.Abs(CInt(EcuTables.Tables("MemoryMap").Rows(pos)("Binary_Format"))) <> BinaryBox.CheckState Then
+        If Math.Abs(CInt(DeviceDataSet.Tables("MemoryMap").Rows(pos)("Binary_Format"))) <> BinaryBox.CheckState Then
             ' -1 * CheckState is nonzero for any state other than Unchecked, so the column is
             ' stored as True for Checked and False for Unchecked.
-            EcuTables.Tables("MemoryMap").Rows(pos)("Binary_Format") = ((-1 * BinaryBox.CheckState) <> 0)
+            DeviceDataSet.Tables("MemoryMap").Rows(pos)("Binary_Format") = ((-1 * BinaryBox.CheckState) <> 0)
             ReSyncMemoryMap()
         End If
 
@@ -306,8 +306,8 @@ Partial Public Class Memory_Control
         Dim pos As Integer = MemoryMapNavigator.BindingSource.Position
         ' This column is stored as 0/1 through BoolToInt01. Math.Abs also makes a stored -1 match
         ' a checked box, and the write and resync happen only on a real difference.
-        If Math.Abs(CInt(EcuTables.Tables("MemoryMap").Rows(pos)("SendStartAddressAndSize"))) <> BoolToInt01(SendStartAddressAndSize.Checked) Then
-            EcuTables.Tables("MemoryMap").Rows(pos)("SendStartAddressAndSize") = BoolToInt01(SendStartAddressAndSize.Checked)
+        If Math.Abs(CInt(DeviceDataSet.Tables("MemoryMap").Rows(pos)("SendStartAddressAndSize"))) <> BoolToInt01(SendStartAddressAndSize.Checked) Then
+            DeviceDataSet.Tables("MemoryMap").Rows(pos)("SendStartAddressAndSize") = BoolToInt01(SendStartAddressAndSize.Checked)
             ReSyncMemoryMap()
         End If
     End Sub
@@ -316,8 +316,8 @@ Partial Public Class Memory_Control
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
         Dim pos As Integer = MemoryMapNavigator.BindingSource.Position
-        If Math.Abs(CInt(EcuTables.Tables("MemoryMap").Rows(pos)("SendSizeAfterACK"))) <> BoolToInt01(SendSizeAfterACK.Checked) Then
-            EcuTables.Tables("MemoryMap").Rows(pos)("SendSizeAfterACK") = BoolToInt01(SendSizeAfterACK.Checked)
+        If Math.Abs(CInt(DeviceDataSet.Tables("MemoryMap").Rows(pos)("SendSizeAfterACK"))) <> BoolToInt01(SendSizeAfterACK.Checked) Then
+            DeviceDataSet.Tables("MemoryMap").Rows(pos)("SendSizeAfterACK") = BoolToInt01(SendSizeAfterACK.Checked)
             ReSyncMemoryMap()
         End If
     End Sub
@@ -326,8 +326,8 @@ Partial Public Class Memory_Control
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
         Dim pos As Integer = MemoryMapNavigator.BindingSource.Position
-        If Math.Abs(CInt(EcuTables.Tables("MemoryMap").Rows(pos)("SendStartAddressAndSizeAfterACK"))) <> BoolToInt01(SendStartAddressAndSizeAfterACK.Checked) Then
-            EcuTables.Tables("MemoryMap").Rows(pos)("SendStartAddressAndSizeAfterACK") = BoolToInt01(SendStartAddressAndSizeAfterACK.Checked)
+        If Math.Abs(CInt(DeviceDataSet.Tables("MemoryMap").Rows(pos)("SendStartAddressAndSizeAfterACK"))) <> BoolToInt01(SendStartAddressAndSizeAfterACK.Checked) Then
+            DeviceDataSet.Tables("MemoryMap").Rows(pos)("SendStartAddressAndSizeAfterACK") = BoolToInt01(SendStartAddressAndSizeAfterACK.Checked)
             ReSyncMemoryMap()
         End If
     End Sub

@@ -259,10 +259,10 @@ Partial Public Class Memory_Control
         ' Math.Abs maps a stored True (-1 as Integer) to 1, so the row value compares with
         ' CheckState (Unchecked 0, Checked 1). The row is written and a change is recorded only
         ' when they differ, so re-showing the same value flags nothing.
-        If Math.Abs(CType(DataDS.Tables("MemoryMap").Rows(Position).Item("TestIdDevice"), Integer)) <> TestIdDevice.CheckState Then
+        If Math.Abs(CType(DeviceDataSet.Tables("MemoryMap").Rows(Position).Item("TestIdDevice"), Integer)) <> TestIdDevice.CheckState Then
             ' CBool(-1 * CheckState) gives True for Checked, and also for Indeterminate (-2);
             ' Unchecked gives False.
-            DataDS.Tables("MemoryMap").Rows(Position).Item("TestIdDevice") = CBool(-1 * TestIdDevice.CheckState)
+            DeviceDataSet.Tables("MemoryMap").Rows(Position).Item("TestIdDevice") = CBool(-1 * TestIdDevice.CheckState)
             SetHasChanges()
         End If
     End Sub
@@ -271,12 +271,12 @@ Partial Public Class Memory_Control
         If Not Module1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         Dim NewRow As System.Data.DataRow
-        NewRow = DataDS.Tables("MemoryMap").NewRow
+        NewRow = DeviceDataSet.Tables("MemoryMap").NewRow
         ' Counter comes from the current row count, e.g. with 3 rows the new row gets 4.
-        NewRow("Counter") = DataDS.Tables("MemoryMap").Rows.Count + 1
-        DataDS.Tables("MemoryMap").Rows.Add(NewRow)
+        NewRow("Counter") = DeviceDataSet.Tables("MemoryMap").Rows.Count + 1
+        DeviceDataSet.Tables("MemoryMap").Rows.Add(NewRow)
         ' Moves to the last index, which is the row just added.
-        MemoryMapNavigator.BindingSource.Position = DataDS.Tables("MemoryMap").Rows.Count - 1
+        MemoryMapNavigator.BindingSource.Position = DeviceDataSet.Tables("MemoryMap").Rows.Count - 1
         SetDirtyThings(False)
         ' The lock is requested before the record is loaded into the controls. The handlers here
         ' return early while myLockGrid is set.
@@ -316,8 +316,8 @@ Partial Public Class Memory_Control
         If Not Module1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         Dim Position As Integer = MemoryMapNavigator.BindingSource.Position
-        If Math.Abs(CType(DataDS.Tables("MemoryMap").Rows(Position).Item("Comparison"), Integer)) <> Comparison.CheckState Then
-            DataDS.Tables("MemoryMap").Rows(Position).Item("Comparison") = CBool(-1 * Comparison.CheckState)
+        If Math.Abs(CType(DeviceDataSet.Tables("MemoryMap").Rows(Position).Item("Comparison"), Integer)) <> Comparison.CheckState Then
+            DeviceDataSet.Tables("MemoryMap").Rows(Position).Item("Comparison") = CBool(-1 * Comparison.CheckState)
             SetHasChanges()
         End If
     End Sub
@@ -326,29 +326,29 @@ Partial Public Class Memory_Control
         If Not Module1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         Dim Position As Integer = MemoryMapNavigator.BindingSource.Position
-        If Math.Abs(CType(DataDS.Tables("MemoryMap").Rows(Position).Item("LearnEnable"), Integer)) <> LearnEnable.CheckState Then
-            DataDS.Tables("MemoryMap").Rows(Position).Item("LearnEnable") = CBool(-1 * LearnEnable.CheckState)
+        If Math.Abs(CType(DeviceDataSet.Tables("MemoryMap").Rows(Position).Item("LearnEnable"), Integer)) <> LearnEnable.CheckState Then
+            DeviceDataSet.Tables("MemoryMap").Rows(Position).Item("LearnEnable") = CBool(-1 * LearnEnable.CheckState)
             SetHasChanges()
         End If
         ' Visibility is recomputed even when nothing was written, from the row value combined with
         ' VersioneEnabledLearn.
-        learnGB.Visible = CType(DataDS.Tables("MemoryMap").Rows(Position).Item("LearnEnable"), Boolean) And VersioneEnabledLearn
+        learnGB.Visible = CType(DeviceDataSet.Tables("MemoryMap").Rows(Position).Item("LearnEnable"), Boolean) And VersioneEnabledLearn
     End Sub
 
     Private Sub LearnDataGrid_CellEndEdit(sender As System.Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles LearnDataGrid.CellEndEdit
         If Not Module1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         Dim Position As Integer = MemoryMapNavigator.BindingSource.Position
-        Dim r As DataRow = DataDS.Tables("MemoryMap").Rows(Position)
+        Dim r As DataRow = DeviceDataSet.Tables("MemoryMap").Rows(Position)
         Dim fieldname As String = LearnDataGrid.Columns(e.ColumnIndex).Name
         Try
             ' The learn grid edits only its first row, and the column Name must match a MemoryMap
             ' column.
-            DataDS.Tables("MemoryMap").Rows(Position).Item(fieldname) = LearnDataGrid.Rows(0).Cells(e.ColumnIndex).Value
+            DeviceDataSet.Tables("MemoryMap").Rows(Position).Item(fieldname) = LearnDataGrid.Rows(0).Cells(e.ColumnIndex).Value
             SetHasChanges()
         Catch
             SuperDebugPrint("catch")
-            LearnDataGrid.Rows(0).Cells(e.ColumnIndex).Value = DataDS.Tables("MemoryMap").Rows(Position).Item(fieldname)
+            LearnDataGrid.Rows(0).Cells(e.ColumnIndex).Value = DeviceDataSet.Tables("MemoryMap").Rows(Position).Item(fieldname)
         End Try
     End Sub
 

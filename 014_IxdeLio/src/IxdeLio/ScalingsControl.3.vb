@@ -129,7 +129,7 @@ sender As Object, e As KeyEventArgs
         ' The dataset is closed and reinitialised before unused scalings are removed. The scaling
         ' data and the related-object list are reloaded afterwards, so the panel shows the state
         ' after removal.
-        FunLavoro.ChiudiDataset(CommonModuleDEV.DatasetCorrente)
+        FunLavoro.ChiudiDataset(DeviceDataSet)
         FunLavoro.Inizializza(True)
         FunLavoro.AggiornaWhereMacchine()
         RemoveUnusedScalings()
@@ -142,13 +142,13 @@ sender As Object, e As KeyEventArgs
     Public Sub RegolaLayoutScalature()
         Dim involucrateCalScal As Boolean = False
         Dim involucrateEnumerators As Boolean = False
-        If CommonModuleDEV.DatasetCorrente IsNot Nothing Then
-            If CommonModuleDEV.DatasetCorrente.Tables.Contains("CalibrationScalings") Then
-                If CommonModuleDEV.DatasetCorrente.Tables("CalibrationScalings").Select("Type = 2").Length > 0 Then
+        If DeviceDataSet IsNot Nothing Then
+            If DeviceDataSet.Tables.Contains("CalibrationScalings") Then
+                If DeviceDataSet.Tables("CalibrationScalings").Select("Type = 2").Length > 0 Then
                     involucrateCalScal = True
                 End If
             End If
-            If CommonModuleDEV.DatasetCorrente.Tables.Contains("Enumerators") Then
+            If DeviceDataSet.Tables.Contains("Enumerators") Then
                 involucrateEnumerators = True
             End If
         End If
@@ -200,11 +200,11 @@ sender As Object, e As KeyEventArgs
         ' type.
         CommonModule.GetScalingsControl().LimitTypeList.Items.Add("-")
         Dim I As Integer
-        If CommonModuleDEV.DatasetCorrente.Tables.Contains("CalibrationLimits") Then
+        If DeviceDataSet.Tables.Contains("CalibrationLimits") Then
             Dim rowsLIMITS() As DataRow
             ' Only limit types below 20 are listed, ordered by Type, and only those belonging to
             ' the current calibration type.
-            rowsLIMITS = CommonModuleDEV.DatasetCorrente.Tables("CalibrationLimits").Select("Type < 20", "Type")
+            rowsLIMITS = DeviceDataSet.Tables("CalibrationLimits").Select("Type < 20", "Type")
             Dim IL As Integer
             For IL = 0 To rowsLIMITS.Length - 1
                 If CStr(rowsLIMITS(IL)("CalibrationTypeID")) = CommonModule.CurrentCalibrationTypeID Then
@@ -262,7 +262,7 @@ sender As Object, e As KeyEventArgs
 
         ' The dialog edits a detached copy made with NewRow and never added to the table, so
         ' closing without confirming leaves the stored scaling untouched.
-        Dim R1 As DataRow = CommonModuleDEV.DatasetCorrente.Tables("CalibrationScalings").NewRow
+        Dim R1 As DataRow = DeviceDataSet.Tables("CalibrationScalings").NewRow
         R1("ID") = rigaTipo("ID")
         R1("Type") = rigaTipo("Type")
         R1("G1") = rigaTipo("G1")

@@ -22,8 +22,8 @@ Partial Public Class ScalingsControl
                             Dim CurrentRowView As DataRowView = ScalingsNavigator.BindingSource.Current
                             Dim CurrentRow As DataRow = CurrentRowView.Row
                             Dim ScalingID As String = CurrentRow("ID")
-                            For i = 0 To gDataSet.Tables("CalibrationScalings").Rows.Count - 1
-                                Dim scaling As String = gDataSet.Tables("CalibrationScalings").Rows(i)("ID")
+                            For i = 0 To DeviceDataSet.Tables("CalibrationScalings").Rows.Count - 1
+                                Dim scaling As String = DeviceDataSet.Tables("CalibrationScalings").Rows(i)("ID")
                                 ' The current scaling is left out as a target, since moving
                                 ' objects onto it would change nothing.
                                 If scaling <> ScalingID Then
@@ -64,7 +64,7 @@ Partial Public Class ScalingsControl
             ' 1 to 3 the breakpoint axes. Any other index changes nothing.
             If tableName.Contains("Calibration") Then
                 Dim DimensionIndex As Integer = ScalingRelatedObjectsList.Rows(rigaselezionata).Cells("DimensionIndex").Value
-                Dim cdtTable As DataTable = gDataSet.Tables(tableName)
+                Dim cdtTable As DataTable = DeviceDataSet.Tables(tableName)
                 ' cerco l'index cella da modificare
                 Select Case DimensionIndex
                     Case -1, 0 ' Var_ScalingID
@@ -126,7 +126,7 @@ Partial Public Class ScalingsControl
                         End If
                 End Select
             ElseIf tableName = "Channels" Then
-                Dim cdtTable As DataTable = gDataSet.Tables(tableName)
+                Dim cdtTable As DataTable = DeviceDataSet.Tables(tableName)
                 ' Channels are matched by TabAdr against the grid's Offset, so only the selected
                 ' channel moves.
                 Dim rows() As DataRow = cdtTable.Select("TabAdr = " & Offset & " AND Channel_ScalingID = '" & oldScalingID.Replace("'", "''") & "'")
@@ -137,12 +137,12 @@ Partial Public Class ScalingsControl
                         row.EndEdit()
                         ' The checksum is recomputed after EndEdit so that it includes the new
                         ' scaling ID.
-                        UpdateChannelCheckSum(True, row, gDataSet, False)
+                        UpdateChannelCheckSum(True, row, DeviceDataSet, False)
                         frmDeviceEditor.SetEdited(True)
                     End If
                 Next
             ElseIf tableName = "VirtualChannels" Then
-                Dim cdtTable As DataTable = gDataSet.Tables(tableName)
+                Dim cdtTable As DataTable = DeviceDataSet.Tables(tableName)
                 ' Virtual channels are matched on the old scaling ID alone. Every virtual channel
                 ' on that scaling moves, not just the selected one.
                 Dim rows() As DataRow = cdtTable.Select("VirtualChannel_ScalingID = '" & oldScalingID.Replace("'", "''") & "'")
@@ -151,7 +151,7 @@ Partial Public Class ScalingsControl
                         row.BeginEdit()
                         row("VirtualChannel_ScalingID") = scalatura
                         row.EndEdit()
-                        UpdateVirtualChannelCheckSum(True, row, gDataSet, False)
+                        UpdateVirtualChannelCheckSum(True, row, DeviceDataSet, False)
                         frmDeviceEditor.SetEdited(True)
                     End If
                 Next

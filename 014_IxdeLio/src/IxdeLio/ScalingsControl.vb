@@ -177,7 +177,7 @@ Partial Public Class ScalingsControl
 
         ' References are renamed before the scaling row itself. Each match compares against
         ' CurrentScaling_ID, which still holds the old name.
-        For Each tb As DataTable In dsDBConstructor.Tables
+        For Each tb As DataTable In DeviceDataSet.Tables
             ' Every table whose name contains "Calibration", except the scalings table, is
             ' scanned. Each of the four reference columns is handled only if that table has it.
             If tb.TableName <> "CalibrationScalings" Then
@@ -229,7 +229,7 @@ Partial Public Class ScalingsControl
 
         Dim dt As DataTable
         ' Channels is read without a presence check, while VirtualChannels below is optional.
-        dt = dsDBConstructor.Tables("Channels")
+        dt = DeviceDataSet.Tables("Channels")
         For Each dr As DataRow In dt.Rows
             If StringaNonNull(dr, "Channel_ScalingID") = CurrentScaling_ID Then
                 dr.BeginEdit()
@@ -239,9 +239,9 @@ Partial Public Class ScalingsControl
             End If
         Next
 
-        If dsDBConstructor.Tables.Contains("VirtualChannels") Then
+        If DeviceDataSet.Tables.Contains("VirtualChannels") Then
             Dim dtvc As DataTable
-            dtvc = dsDBConstructor.Tables("VirtualChannels")
+            dtvc = DeviceDataSet.Tables("VirtualChannels")
             For Each drvc As DataRow In dtvc.Rows
                 If StringaNonNull(drvc, "VirtualChannel_ScalingID") = CurrentScaling_ID Then
                     drvc.BeginEdit()
@@ -256,7 +256,7 @@ Partial Public Class ScalingsControl
         Dim aScalingList() As DataRow
 
         ' Finds the scaling by its old ID, escaped the same way as the filter above.
-        aScalingList = dsDBConstructor.Tables("CalibrationScalings").Select("ID='" & Replace(CurrentScaling_ID, "'", "''") & "'")
+        aScalingList = DeviceDataSet.Tables("CalibrationScalings").Select("ID='" & Replace(CurrentScaling_ID, "'", "''") & "'")
         If aScalingList.Length > 0 Then
 
 
@@ -291,7 +291,7 @@ Partial Public Class ScalingsControl
         Dim tablename As String = "CalibrationScalings"
 
         ' Without a scalings table there is nothing to delete.
-        If dsDBConstructor.Tables.Contains(tablename) = False Then
+        If DeviceDataSet.Tables.Contains(tablename) = False Then
             Exit Sub
         End If
 
@@ -304,7 +304,7 @@ Partial Public Class ScalingsControl
             Dim messaggio As String = ""
 
             Dim callinglistarray As New List(Of CollegatoInfo)
-            searchCollegateToScaling(dsDBConstructor, CurrentCalibrationScaling_ID, callinglistarray)
+            searchCollegateToScaling(DeviceDataSet, CurrentCalibrationScaling_ID, callinglistarray)
 
             Unused = callinglistarray.Count = 0
 

@@ -78,7 +78,7 @@ Public Class TypesControl
 
             Dim TipoGiaEsistente As Boolean = False
             'verifica che nuovo ID non sia già in uso
-            For Each tabellarow As DataRow In ObjXmlDoc.Tables("CalibrationTypes").Rows
+            For Each tabellarow As DataRow In DeviceDataSet.Tables("CalibrationTypes").Rows
                 ' The comparison ignores case, and the renamed row is still in the table. A rename
                 ' that only changes letter case therefore always finds itself and prompts again.
                 If CType(tabellarow("ID"), String).ToUpper = CalibrationTypeNewId.ToUpper Then
@@ -97,7 +97,7 @@ Public Class TypesControl
         datarow("ID") = CalibrationTypeNewId
 
         'Aggiorna tutte altre tabelle
-        For Each Table As DataTable In ObjXmlDoc.Tables
+        For Each Table As DataTable In DeviceDataSet.Tables
             For Each COLUMN As DataColumn In Table.Columns
                 If COLUMN.ColumnName = "CalibrationTypeID" Then
                     For indice As Integer = 0 To Table.Rows.Count - 1
@@ -281,7 +281,7 @@ Public Class TypesControl
     Private Sub EsportaACSV_Click(sender As Object, e As EventArgs) Handles EsportaACSV.Click
         Dim nomefile As String = ""
         Dim category As Integer = 1
-        If ObjXmlDoc.Tables("CalibrationTypes").Columns.Contains("Category") Then
+        If DeviceDataSet.Tables("CalibrationTypes").Columns.Contains("Category") Then
             Dim datarow As DataRow = CType(TypesControlCorrente.TypesNavigator.BindingSource.List(TypesControlCorrente.TypesNavigator.BindingSource.Position), DataRowView).Row
             category = CInt(datarow.Item("Category"))
         Else
@@ -351,10 +351,10 @@ Public Class TypesControl
         Mode_String = forza_date_frmimp_string(aDummy)
 
         ' ELFData must hold at least one row. Empty size or address text becomes 0 through Val.
-        NomeStringaID = StringaNonNull(ObjXmlDoc.Tables("ELFData").Rows(0), "ELFIDStringName")
-        indirizzoStringaID = CLng(Val(StringaNonNull(ObjXmlDoc.Tables("ELFData").Rows(0), "ELFIDStringAddress")))
+        NomeStringaID = StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFIDStringName")
+        indirizzoStringaID = CLng(Val(StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFIDStringAddress")))
 
-        Dim lunghezza As Integer = CType(Val(StringaNonNull(ObjXmlDoc.Tables("ELFData").Rows(0), "ELFIDStringSize")), Integer)
+        Dim lunghezza As Integer = CType(Val(StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFIDStringSize")), Integer)
 
         Dim datarow As DataRow = CType(TypesControlCorrente.TypesNavigator.BindingSource.List(TypesControlCorrente.TypesNavigator.BindingSource.Position), DataRowView).Row
         Dim vname As String = CType(datarow.Item("FactoryName"), String)
@@ -369,7 +369,7 @@ Public Class TypesControl
             Caricamento_OK = Elf.LoadElfForValidation(FlagRamFactory, Mode_String,
                        Get_signature_list_from_ObjXmlDoc(),
                        flagbranchcode(),
-                       LoadElfForced(False), AssemblyVersion(ObjXmlDoc),
+                       LoadElfForced(False), AssemblyVersion(DeviceDataSet),
                        NomeStringaID,
                        lunghezza,
                        Messaggio, indirizzoStringaID)
@@ -612,10 +612,10 @@ Public Class TypesControl
     ''' </summary>
     Public Function tuttaLaCategoriaIsVuota() As Boolean
         If GestioneEventiAttiva Then
-            If ObjXmlDoc.Tables("CalibrationTypes").Columns.Contains("SelectorVariableOffset") Then
+            If DeviceDataSet.Tables("CalibrationTypes").Columns.Contains("SelectorVariableOffset") Then
                 Dim datarow As DataRow = CType(TypesNavigator.BindingSource.Current, DataRowView).Row
                 Dim category As Integer = CType(datarow("Category"), Integer)
-                For Each temprow As DataRow In ObjXmlDoc.Tables("CalibrationTypes").Rows
+                For Each temprow As DataRow In DeviceDataSet.Tables("CalibrationTypes").Rows
                     If CType(temprow("Category"), Integer) = category And CType(temprow("SelectorVariableOffset"), String) <> "" Then
                         Return False
                     End If
@@ -630,13 +630,13 @@ Public Class TypesControl
     ''' </summary>
     Public Function descrittoreCorrenteHaSelettoreConSizeDiversaDaomologo() As Boolean
         If GestioneEventiAttiva Then
-            If ObjXmlDoc.Tables("CalibrationTypes").Columns.Contains("SelectorVariableOffset") Then
+            If DeviceDataSet.Tables("CalibrationTypes").Columns.Contains("SelectorVariableOffset") Then
                 If tuttaLaCategoriaIsVuota() = False Then
                     Dim datarow As DataRow = CType(TypesNavigator.BindingSource.Current, DataRowView).Row
                     Dim category As Integer = CType(datarow("Category"), Integer)
                     Dim Offset As String = CType(datarow("SelectorVariableOffset"), String)
                     Dim size As Integer = CType(datarow("SelectorVariableSize"), Integer)
-                    For Each temprow As DataRow In ObjXmlDoc.Tables("CalibrationTypes").Rows
+                    For Each temprow As DataRow In DeviceDataSet.Tables("CalibrationTypes").Rows
                         If CType(temprow("Category"), Integer) = category And (CType(temprow("SelectorVariableSize"), Integer) <> size) Then
                             Return True
                         End If
@@ -652,12 +652,12 @@ Public Class TypesControl
     ''' </summary>
     Public Function descrittoreCorrenteHaSelettoreConOffsetDiversoDaomologo() As Boolean
         If GestioneEventiAttiva Then
-            If ObjXmlDoc.Tables("CalibrationTypes").Columns.Contains("SelectorVariableOffset") Then
+            If DeviceDataSet.Tables("CalibrationTypes").Columns.Contains("SelectorVariableOffset") Then
                 If tuttaLaCategoriaIsVuota() = False Then
                     Dim datarow As DataRow = CType(TypesNavigator.BindingSource.Current, DataRowView).Row
                     Dim category As Integer = CType(datarow("Category"), Integer)
                     Dim Offset As String = CType(datarow("SelectorVariableOffset"), String)
-                    For Each temprow As DataRow In ObjXmlDoc.Tables("CalibrationTypes").Rows
+                    For Each temprow As DataRow In DeviceDataSet.Tables("CalibrationTypes").Rows
                         If CType(temprow("Category"), Integer) = category And (CType(temprow("SelectorVariableOffset"), String) <> Offset) Then
                             Return True
                         End If
@@ -673,13 +673,13 @@ Public Class TypesControl
     ''' </summary>
     Public Function descrittoreCorrenteHaSelettoreConValoreUgualeAOmologo() As Boolean
         If GestioneEventiAttiva Then
-            If ObjXmlDoc.Tables("CalibrationTypes").Columns.Contains("SelectorVariableOffset") Then
+            If DeviceDataSet.Tables("CalibrationTypes").Columns.Contains("SelectorVariableOffset") Then
                 If tuttaLaCategoriaIsVuota() = False Then
                     Dim datarow As DataRow = CType(TypesNavigator.BindingSource.Current, DataRowView).Row
                     Dim ID As String = CType(datarow("ID"), String)
                     Dim category As Integer = CType(datarow("Category"), Integer)
                     Dim value As Integer = CType(datarow("SelectorVariableValue"), Integer)
-                    For Each temprow As DataRow In ObjXmlDoc.Tables("CalibrationTypes").Rows
+                    For Each temprow As DataRow In DeviceDataSet.Tables("CalibrationTypes").Rows
                         If CType(temprow("Category"), Integer) = category And CType(temprow("ID"), String) <> ID And (CType(temprow("SelectorVariableValue"), Integer) = value) Then
                             Return True
                         End If

@@ -70,40 +70,40 @@ Partial Class Values_Control
         Dim tmpPropertyItems As Dictionary(Of Integer, propertyItem)
         '---------- tab generali--------
         tmpPropertyItems = New Dictionary(Of Integer, propertyItem)
-        tmpPropertyItems.Add(0, New propertyItem("FactoryName", GetLangItem("frmDeviceEditor", "LABEL_CH_FACTORYNAME", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor))
-        tmpPropertyItems.Add(30, New propertyItem("Type", GetLangItem("frmDeviceEditor", "LABEL_C_TYPE", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckComboBox, Nothing, Nothing, TypeNameList, True, True))
-        tmpPropertyItems.Add(31, New propertyItem("SubType", GetLangItem("frmDeviceEditor", "LABEL_C_SUBTYPE", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckComboBox, Nothing, Nothing, SubTypeNameList, True, True))
-        tmpPropertyItems.Add(1, New propertyItem("Address", GetLangItem("frmDeviceEditor", "LABEL_CH_ADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.nCheckBox, Nothing, Nothing, Nothing, False, enableASAP2, ValuesBar.EnabledControlForeColor))
+        tmpPropertyItems.Add(0, New propertyItem("FactoryName", GetLangItem("frmDeviceEditor", "LABEL_CH_FACTORYNAME", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor))
+        tmpPropertyItems.Add(30, New propertyItem("Type", GetLangItem("frmDeviceEditor", "LABEL_C_TYPE", Nothing), PROPERTYCONTROL_ITEMTYPE.COMBOBOX, Nothing, Nothing, TypeNameList, True, True))
+        tmpPropertyItems.Add(31, New propertyItem("SubType", GetLangItem("frmDeviceEditor", "LABEL_C_SUBTYPE", Nothing), PROPERTYCONTROL_ITEMTYPE.COMBOBOX, Nothing, Nothing, SubTypeNameList, True, True))
+        tmpPropertyItems.Add(1, New propertyItem("Address", GetLangItem("frmDeviceEditor", "LABEL_CH_ADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, enableASAP2, ValuesBar.EnabledControlForeColor))
         Dim nBitMin As Double = 0
         Dim nBitMax As Double = 7
-        tmpPropertyItems.Add(3, New propertyItem("OffsetByte", GetLangItem("frmDeviceEditor", "LABEL_C_OFFSETBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor, , , 0, &H7FFFFFFF))
-        tmpPropertyItems.Add(4, New propertyItem("OffsetBit", GetLangItem("frmDeviceEditor", "LABEL_C_OFFSETBIT", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor, , , 0, &H7FFFFFFF))
+        tmpPropertyItems.Add(3, New propertyItem("OffsetByte", GetLangItem("frmDeviceEditor", "LABEL_C_OFFSETBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor, , , 0, &H7FFFFFFF))
+        tmpPropertyItems.Add(4, New propertyItem("OffsetBit", GetLangItem("frmDeviceEditor", "LABEL_C_OFFSETBIT", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor, , , 0, &H7FFFFFFF))
         Dim nByteMin As Double = 0
         Dim nByteMax As Double = 32767
-        tmpPropertyItems.Add(5, New propertyItem("NByte", GetLangItem("frmDeviceEditor", "LABEL_C_NBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor, , , nByteMin, nByteMax))
-        tmpPropertyItems.Add(6, New propertyItem("NBit", GetLangItem("frmDeviceEditor", "LABEL_C_NBIT", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor, , , nBitMin, nBitMax))
+        tmpPropertyItems.Add(5, New propertyItem("NByte", GetLangItem("frmDeviceEditor", "LABEL_C_NBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor, , , nByteMin, nByteMax))
+        tmpPropertyItems.Add(6, New propertyItem("NBit", GetLangItem("frmDeviceEditor", "LABEL_C_NBIT", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor, , , nBitMin, nBitMax))
 
-        tmpPropertyItems.Add(7, New propertyItem("UseMaxSize", GetLangItem("frmDeviceEditor", "LABEL_X_USEMAXSIZE", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, Nothing, Nothing, False, enableASAP2))
-        tmpPropertyItems.Add(8, New propertyItem("Signed", GetLangItem("frmDeviceEditor", "LABEL_CH_SIGNED", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, Nothing, Nothing, Not enableASAP2, True))
-        tmpPropertyItems.Add(9, New propertyItem("Float", GetLangItem("frmDeviceEditor", "LABEL_CH_FLOAT", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, Nothing, Nothing, False, enableASAP2))
+        tmpPropertyItems.Add(7, New propertyItem("UseMaxSize", GetLangItem("frmDeviceEditor", "LABEL_X_USEMAXSIZE", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, enableASAP2))
+        tmpPropertyItems.Add(8, New propertyItem("Signed", GetLangItem("frmDeviceEditor", "LABEL_CH_SIGNED", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, Not enableASAP2, True))
+        tmpPropertyItems.Add(9, New propertyItem("Float", GetLangItem("frmDeviceEditor", "LABEL_CH_FLOAT", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, enableASAP2))
 
         tmpPropertyGroups.Add(0, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_MAINPROPERTYGROUP", Nothing), tmpPropertyItems, True, True))
 
         '-------- tab nomi
         tmpPropertyItems = New Dictionary(Of Integer, propertyItem)
 
-        tmpPropertyItems.Add(15, New propertyItem("VarNameL" & Trim(Str(Last_Used_Language)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True))
-        tmpPropertyItems.Add(16, New propertyItem("DescL" & Trim(Str(Last_Used_Language)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True))
+        tmpPropertyItems.Add(15, New propertyItem("VarNameL" & Trim(Str(Last_Used_Language)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, True, True))
+        tmpPropertyItems.Add(16, New propertyItem("DescL" & Trim(Str(Last_Used_Language)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, True, True))
         '-----------ASAP3 tab 
-        tmpPropertyItems.Add(17, New propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, "", Nothing, ENABLEASAP3, ENABLEASAP3, Nothing, Nothing))
-        tmpPropertyItems.Add(18, New propertyItem("ASAP3UsesELFAddress", GetLangItem("frmDeviceEditor", "LABEL_C_ASAP3USESELFADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, Nothing, Nothing, ENABLEASAP3, ENABLEASAP3))
+        tmpPropertyItems.Add(17, New propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, "", Nothing, ENABLEASAP3, ENABLEASAP3, Nothing, Nothing))
+        tmpPropertyItems.Add(18, New propertyItem("ASAP3UsesELFAddress", GetLangItem("frmDeviceEditor", "LABEL_C_ASAP3USESELFADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, ENABLEASAP3, ENABLEASAP3))
         tmpPropertyGroups.Add(1, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NAMESPROPERTYGROUP", Nothing), tmpPropertyItems, True, True))
 
         '-------------- tab ui
         tmpPropertyItems = New Dictionary(Of Integer, propertyItem)
 
-        tmpPropertyItems.Add(33, New propertyItem("Var_Format", GetLangItem("frmDeviceEditor", "TXT24", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True))
-        tmpPropertyItems.Add(34, New propertyItem("Var_Unit", GetLangItem("frmDeviceEditor", "TXT25", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True))
+        tmpPropertyItems.Add(33, New propertyItem("Var_Format", GetLangItem("frmDeviceEditor", "TXT24", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, True, True))
+        tmpPropertyItems.Add(34, New propertyItem("Var_Unit", GetLangItem("frmDeviceEditor", "TXT25", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, True, True))
 
 
         tmpPropertyGroups.Add(3, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_UIPROPERTYGROUP", Nothing), tmpPropertyItems, True, True))
@@ -121,20 +121,20 @@ Partial Class Values_Control
         GetToolTip.SetToolTip(customScalingOrFormula.SelectScaling, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_SCALING_LIST", Nothing))
         GetToolTip.SetToolTip(customScalingOrFormula.SelectFormula, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_FORMULA_LIST", Nothing))
 
-        tmpPropertyItems.Add(20, New propertyItem("Var_ScalingOrFormulaID", GetLangItem("frmDeviceEditor", "LABEL_CH_SCALINGID", Nothing), PROPERTYCONTROL_ITEMTYPE.CustomControl, customScalingOrFormula, Nothing, Nothing, True, True))
+        tmpPropertyItems.Add(20, New propertyItem("Var_ScalingOrFormulaID", GetLangItem("frmDeviceEditor", "LABEL_CH_SCALINGID", Nothing), PROPERTYCONTROL_ITEMTYPE.CUSTOM, customScalingOrFormula, Nothing, Nothing, True, True))
 
-        tmpPropertyItems.Add(21, New propertyItem("Var_Min", GetLangItem("frmDeviceEditor", "LABEL_CH_MINVAL", Nothing), PROPERTYCONTROL_ITEMTYPE.nCheckBox, Nothing, Nothing, Nothing, False, True, ValuesBar.EnabledControlForeColor))
-        tmpPropertyItems.Add(22, New propertyItem("Var_MinEdit", GetLangItem("frmDeviceEditor", "LABEL_CH_MINCUST", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True))
-        tmpPropertyItems.Add(25, New propertyItem("Var_MaxEdit", GetLangItem("frmDeviceEditor", "LABEL_CH_MAXCUST", Nothing), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True))
-        tmpPropertyItems.Add(26, New propertyItem("Var_Max", GetLangItem("frmDeviceEditor", "LABEL_CH_MAXVAL", Nothing), PROPERTYCONTROL_ITEMTYPE.nCheckBox, Nothing, Nothing, Nothing, False, True, ValuesBar.EnabledControlForeColor))
+        tmpPropertyItems.Add(21, New propertyItem("Var_Min", GetLangItem("frmDeviceEditor", "LABEL_CH_MINVAL", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, True, ValuesBar.EnabledControlForeColor))
+        tmpPropertyItems.Add(22, New propertyItem("Var_MinEdit", GetLangItem("frmDeviceEditor", "LABEL_CH_MINCUST", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, True, True))
+        tmpPropertyItems.Add(25, New propertyItem("Var_MaxEdit", GetLangItem("frmDeviceEditor", "LABEL_CH_MAXCUST", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, True, True))
+        tmpPropertyItems.Add(26, New propertyItem("Var_Max", GetLangItem("frmDeviceEditor", "LABEL_CH_MAXVAL", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, True, ValuesBar.EnabledControlForeColor))
 
         tmpPropertyGroups.Add(2, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_ENGPROPERTYGROUP", Nothing), tmpPropertyItems, True, True))
         '------------------ tab eventi
         tmpPropertyItems = New Dictionary(Of Integer, propertyItem)
 
 
-        tmpPropertyItems.Add(60, New propertyItem("Exportable", GetLangItem("frmDeviceEditor", "LABEL_C_EXPORTTOASAP2", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, Nothing, Nothing, True, enableASAP2 And ASAP2_version_5))
-        tmpPropertyItems.Add(61, New propertyItem("Open", GetLangItem("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing), PROPERTYCONTROL_ITEMTYPE.CheckBox, Nothing, Nothing, Nothing, True, True, , , , , , GetLangItem("ToolTip", "OPENVARIABLE", Nothing)))
+        tmpPropertyItems.Add(60, New propertyItem("Exportable", GetLangItem("frmDeviceEditor", "LABEL_C_EXPORTTOASAP2", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, True, enableASAP2 And ASAP2_version_5))
+        tmpPropertyItems.Add(61, New propertyItem("Open", GetLangItem("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, True, True, , , , , , GetLangItem("ToolTip", "OPENVARIABLE", Nothing)))
 
 
         tmpPropertyGroups.Add(6, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_EVPROPERTYGROUP", Nothing), tmpPropertyItems, True, True))
@@ -145,7 +145,7 @@ Partial Class Values_Control
         tmpMultilineTextBox.Name = "Notes"
         tmpMultilineTextBox.Font = New Font(tmpMultilineTextBox.Font.FontFamily, tmpMultilineTextBox.Font.Size * ValuesBar.FontScale)
         tmpPropertyItems.Add(70, New propertyItem("Notes", GetLangItem("frmDeviceEditor", "LABEL_C_NOTES", Nothing),
-                    PROPERTYCONTROL_ITEMTYPE.CustomControl, tmpMultilineTextBox, Nothing, Nothing, True, True, Nothing, Nothing, tmpMultilineTextBox.Font.Size * 10))
+                    PROPERTYCONTROL_ITEMTYPE.CUSTOM, tmpMultilineTextBox, Nothing, Nothing, True, True, Nothing, Nothing, tmpMultilineTextBox.Font.Size * 10))
 
         tmpPropertyGroups.Add(7, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NOTESGROUP", Nothing), tmpPropertyItems, True, True))
         ValuesBar.AddGroups(tmpPropertyGroups)

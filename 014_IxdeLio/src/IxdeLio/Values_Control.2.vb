@@ -46,7 +46,7 @@ Partial Public Class Values_Control
         If MainFormWrapper.xConnected Then
             If propertyItem.Name <> "" And propertyItem.Enabled Then
                 Select Case propertyItem.PropertyItemType
-                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.ITEM_COMBOBOX_EX
+                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.COMBOBOX
                         Select Case propertyItem.Name
                             Case ("Notes")
                                 Dim NewValue As String = CType(eventValue, String)
@@ -103,7 +103,7 @@ Partial Public Class Values_Control
                         End Select
 
 
-                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.ITEM_COMBOBOX
+                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.COMBOBOX
                         Select Case propertyItem.Name
                             Case ("Type")
                                 ' Nothing happens when the chosen code already matches the row's
@@ -144,7 +144,7 @@ Partial Public Class Values_Control
                         End Select
 
 
-                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.ITEM_TEXTBOX
+                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.TEXT
                         ' here change item text and revert if necessary - update the datarow if content is valid
                         Dim TextBoxValue As String = CType(eventValue, String)
                         Dim InternalValue As Double
@@ -181,7 +181,7 @@ Partial Public Class Values_Control
                         ' always ends up showing the row's content.
                         ValuesBar.ChangeItem(itemIndex, Nothing, TextBoxValue, Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
 
-                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.ITEM_CHECKBOX
+                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX
                         Dim checkState As Boolean = CType(eventValue, Boolean)
                         If Not Convert.ToBoolean(CType(Values_Navigator.BindingSource.Current, DataRowView).Row(propertyItem.Name)) = checkState Then
                             ' The pending grid edit is committed before the row is written, as in
@@ -198,8 +198,8 @@ Partial Public Class Values_Control
 
                             Modified = True
                         End If
-                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.ITEM_COMBOBOX_EX_LIST
-                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.ITEM_DISPLAY_LIST
+                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.COMBOBOX
+                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.LABEL
                 End Select
 
 
@@ -446,7 +446,7 @@ Partial Public Class Values_Control
                     ' walk correct.
                     For i = elenco.Count - 1 To 0 Step -1
                         j = elenco(i)
-                        If Not DS.Tables("CalibrationValues").Rows(j).RowState = DataRowState.Deleted Then
+                        If Not DeviceDataSet.Tables("CalibrationValues").Rows(j).RowState = DataRowState.Deleted Then
                             Dim nr As DataRow = CType(VALUES_ALL.Rows(j).DataBoundItem, DataRowView).Row
                             nr.Delete()
                         End If
@@ -454,7 +454,7 @@ Partial Public Class Values_Control
                     ' After AcceptChanges the deleted rows are removed from the table and no
                     ' longer carry the Deleted state. RejectChanges cannot bring them back, and
                     ' nothing downstream can see them as deletions.
-                    DS.Tables("CalibrationValues").AcceptChanges()
+                    DeviceDataSet.Tables("CalibrationValues").AcceptChanges()
 
 
                     System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
@@ -465,7 +465,7 @@ Partial Public Class Values_Control
                     RichiamaSalvataggioLayout()
                     ' The flag passed is whether any value is left for the current
                     ' CalibrationTypeID.
-                    NotificaCheStiAltAccorgendo(DS.Tables("CalibrationValues").Select("CalibrationTypeID='" & CalibrationTypeID & "'").Length > 0)
+                    NotificaCheStiAltAccorgendo(DeviceDataSet.Tables("CalibrationValues").Select("CalibrationTypeID='" & CalibrationTypeID & "'").Length > 0)
                     ' With the values filter active, the filter is re-run and the dependent lists
                     ' are rebuilt to match the remaining rows.
                     If DatabaseLogin.FiltroValuesAttivo Then
@@ -485,7 +485,7 @@ Partial Public Class Values_Control
                     Setta_e_valuta_SelectSuSelectedCalibrationScaling()
                     ' The main control refreshes its record only when values of this calibration
                     ' type remain.
-                    If DS.Tables("CalibrationValues").Select("CalibrationTypeID = '" & CalibrationTypeID & "'").Length > 0 Then
+                    If DeviceDataSet.Tables("CalibrationValues").Select("CalibrationTypeID = '" & CalibrationTypeID & "'").Length > 0 Then
                         MainFormWrapper.MainUserControlRef().CambiaRecordSecco()
                     End If
                     SetLayoutNeeded()

@@ -294,8 +294,8 @@ Partial Public Class Values_Control
         Next
 
         ' Groups 7 and 6 are usable only when CalibrationValues has at least one row.
-        ValuesBar.ChangeGroup(7, , ApplicationDataSet.Tables("CalibrationValues").Rows.Count > 0)
-        ValuesBar.ChangeGroup(6, , ApplicationDataSet.Tables("CalibrationValues").Rows.Count > 0)
+        ValuesBar.ChangeGroup(7, , DeviceDataSet.Tables("CalibrationValues").Rows.Count > 0)
+        ValuesBar.ChangeGroup(6, , DeviceDataSet.Tables("CalibrationValues").Rows.Count > 0)
 
     End Sub
 

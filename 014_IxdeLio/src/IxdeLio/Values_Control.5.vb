@@ -190,15 +190,15 @@ Partial Public Class Values_Control
                     frmDeviceEditor.Enabled = False
                     ' Sorts the underlying table, not just the grid view. The rows are cleared and
                     ' re-added in ascending OffsetByte order, so the new order persists.
-                    Dim ORDERED_DATATABLE As DataTable = QEX.Tables("CalibrationValues").Copy
-                    CopyTables(QEX.Tables("CalibrationValues"), ORDERED_DATATABLE, "")
+                    Dim ORDERED_DATATABLE As DataTable = DeviceDataSet.Tables("CalibrationValues").Copy
+                    CopyTables(DeviceDataSet.Tables("CalibrationValues"), ORDERED_DATATABLE, "")
                     SortDataTable(ORDERED_DATATABLE, datapropertyname, " ASC")
-                    QEX.Tables("CalibrationValues").Clear()
-                    CopyTables(ORDERED_DATATABLE, QEX.Tables("CalibrationValues"), "")
+                    DeviceDataSet.Tables("CalibrationValues").Clear()
+                    CopyTables(ORDERED_DATATABLE, DeviceDataSet.Tables("CalibrationValues"), "")
                     CambioCalibrationValues(True)
                     ' The re-added rows are marked unchanged, while CambioCalibrationValues has
                     ' already recorded the modification.
-                    QEX.Tables("CalibrationValues").AcceptChanges()
+                    DeviceDataSet.Tables("CalibrationValues").AcceptChanges()
                     VisualizzaNPartNumerToolstrip()
                     RinominaFigliICalIndexCalibrationValuesTabPages()
                     frmDeviceEditor.Enabled = True
@@ -310,7 +310,7 @@ Partial Public Class Values_Control
                         ' The grid row index is used here to index the table rows, so this assumes
                         ' grid rows and table rows are in the same order. That is why the grid is
                         ' reordered before the selection is read.
-                        If QEX.Tables("CalibrationValues").Rows(RigaGriglia).RowState <> DataRowState.Deleted Then
+                        If DeviceDataSet.Tables("CalibrationValues").Rows(RigaGriglia).RowState <> DataRowState.Deleted Then
                             Dim Riga As DataRow = DirectCast(VALUES_ALL.Rows(RigaGriglia).DataBoundItem, DataRowView).Row
                             ' Each edit limit is reset to the full range. For example, Min -10,
                             ' Max 10, MinEdit 0 and MaxEdit 5 become MinEdit -10 and MaxEdit 10.
@@ -321,7 +321,7 @@ Partial Public Class Values_Control
                     ' AcceptChanges and the change notice run only if at least one limit was
                     ' actually written.
                     If VariablesChanged Then
-                        QEX.Tables("CalibrationValues").AcceptChanges()
+                        DeviceDataSet.Tables("CalibrationValues").AcceptChanges()
                         CambioCalibrationValues(True)
                         VisualizzaNPartNumerToolstrip()
                     End If
@@ -332,7 +332,7 @@ Partial Public Class Values_Control
                     VALUES_ALL.Visible = True
                     ColorZeroAndScaledValuesDataGridView(VALUES_ALL)
                     ' The record is reloaded only if some row has the current CalibrationTypeID.
-                    If QEX.Tables("CalibrationValues").Select("CalibrationTypeID = '" & IDCalibrationTypeID & "'").Length > 0 Then
+                    If DeviceDataSet.Tables("CalibrationValues").Select("CalibrationTypeID = '" & IDCalibrationTypeID & "'").Length > 0 Then
                         frmDeviceEditor.CambiaRecordSecco()
                     End If
                 End If

@@ -48,17 +48,17 @@ Public Class VirtualChannelsControl
         Dim MainPropertyGroupsDictionary As New Dictionary(Of Integer, ValnoTix.Types.propertyGroup)
 
         Dim GeneralPropertyItemsDictionary As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
-        GeneralPropertyItemsDictionary.Add(80, New ValnoTix.Types.propertyItem("ID", GetLangItem("frmDeviceEditor", "LABEL_CH_ID", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        GeneralPropertyItemsDictionary.Add(81, New ValnoTix.Types.propertyItem("Formula", GetLangItem("frmDeviceEditor", "LABEL_CH_FORMULA", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        GeneralPropertyItemsDictionary.Add(80, New ValnoTix.Types.propertyItem("ID", GetLangItem("frmDeviceEditor", "LABEL_CH_ID", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        GeneralPropertyItemsDictionary.Add(81, New ValnoTix.Types.propertyItem("Formula", GetLangItem("frmDeviceEditor", "LABEL_CH_FORMULA", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
 
         MainPropertyGroupsDictionary.Add(0, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_MAINPROPERTYGROUP", Nothing), GeneralPropertyItemsDictionary, True, True))
 
         Dim NamesPropertyItemsDictionary As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
         ' The localized name and description items are bound to the columns of the current field
         ' language, the same suffix the search builds.
-        NamesPropertyItemsDictionary.Add(15, New ValnoTix.Types.propertyItem("VarNameL" & Trim(Str(INDICE_LINGUA_CAMPI)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        NamesPropertyItemsDictionary.Add(16, New ValnoTix.Types.propertyItem("DescL" & Trim(Str(INDICE_LINGUA_CAMPI)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        NamesPropertyItemsDictionary.Add(17, New ValnoTix.Types.propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, MY_ENABLE_ASAP3, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        NamesPropertyItemsDictionary.Add(15, New ValnoTix.Types.propertyItem("VarNameL" & Trim(Str(INDICE_LINGUA_CAMPI)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        NamesPropertyItemsDictionary.Add(16, New ValnoTix.Types.propertyItem("DescL" & Trim(Str(INDICE_LINGUA_CAMPI)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        NamesPropertyItemsDictionary.Add(17, New ValnoTix.Types.propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, "", Nothing, True, MY_ENABLE_ASAP3, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
 
         MainPropertyGroupsDictionary.Add(1, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NAMESPROPERTYGROUP", Nothing), NamesPropertyItemsDictionary, True, True))
 
@@ -77,26 +77,26 @@ Public Class VirtualChannelsControl
 
         ToolTip1.SetToolTip(c2.EditScalingOrFormula, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_GO_TO_SCALING_FORMULA", Nothing))
         ToolTip1.SetToolTip(c2.SelectScaling, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_SCALING_LIST", Nothing))
-        EngineeringPropertyItemsDictionary.Add(20, New ValnoTix.Types.propertyItem("VirtualChannel_ScalingID", GetLangItem("frmDeviceEditor", "LABEL_CH_SCALINGID", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_MultiLineTextBox, c2, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        EngineeringPropertyItemsDictionary.Add(22, New ValnoTix.Types.propertyItem("MinGraph", GetLangItem("frmDeviceEditor", "LABEL_CH_MINCUST", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        EngineeringPropertyItemsDictionary.Add(25, New ValnoTix.Types.propertyItem("MaxGraph", GetLangItem("frmDeviceEditor", "LABEL_CH_MAXCUST", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        EngineeringPropertyItemsDictionary.Add(20, New ValnoTix.Types.propertyItem("VirtualChannel_ScalingID", GetLangItem("frmDeviceEditor", "LABEL_CH_SCALINGID", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.TEXT, c2, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        EngineeringPropertyItemsDictionary.Add(22, New ValnoTix.Types.propertyItem("MinGraph", GetLangItem("frmDeviceEditor", "LABEL_CH_MINCUST", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        EngineeringPropertyItemsDictionary.Add(25, New ValnoTix.Types.propertyItem("MaxGraph", GetLangItem("frmDeviceEditor", "LABEL_CH_MAXCUST", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
 
         MainPropertyGroupsDictionary.Add(2, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_ENGPROPERTYGROUP", Nothing), EngineeringPropertyItemsDictionary, True, True))
 
         Dim UIPropertyItemsDictionary As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
-        UIPropertyItemsDictionary.Add(33, New ValnoTix.Types.propertyItem("Format", GetLangItem("frmDeviceEditor", "TXT24", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        UIPropertyItemsDictionary.Add(34, New ValnoTix.Types.propertyItem("Unit", GetLangItem("frmDeviceEditor", "TXT25", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        UIPropertyItemsDictionary.Add(33, New ValnoTix.Types.propertyItem("Format", GetLangItem("frmDeviceEditor", "TXT24", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        UIPropertyItemsDictionary.Add(34, New ValnoTix.Types.propertyItem("Unit", GetLangItem("frmDeviceEditor", "TXT25", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
 
         MainPropertyGroupsDictionary.Add(3, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_UIPROPERTYGROUP", Nothing), UIPropertyItemsDictionary, True, True))
 
         Dim OnlinePropertyItemsDictionary As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
-        OnlinePropertyItemsDictionary.Add(52, New ValnoTix.Types.propertyItem("", GetLangItem("frmDeviceEditor", "TXT18", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelValue, Nothing, "", Nothing, False, True, System.Drawing.Color.White, System.Drawing.Color.FromArgb(0, 128, 128), -1, Double.NaN, Double.NaN, "", False))
-        OnlinePropertyItemsDictionary.Add(53, New ValnoTix.Types.propertyItem("", "", ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_ButtonControl, Nothing, GetLangItem("frmDeviceEditor", "CMD15", Nothing), Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        OnlinePropertyItemsDictionary.Add(52, New ValnoTix.Types.propertyItem("", GetLangItem("frmDeviceEditor", "TXT18", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, "", Nothing, False, True, System.Drawing.Color.White, System.Drawing.Color.FromArgb(0, 128, 128), -1, Double.NaN, Double.NaN, "", False))
+        OnlinePropertyItemsDictionary.Add(53, New ValnoTix.Types.propertyItem("", "", ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.COMMAND, Nothing, GetLangItem("frmDeviceEditor", "CMD15", Nothing), Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
 
         MainPropertyGroupsDictionary.Add(5, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_ONLINEPROPERTYGROUP", Nothing), OnlinePropertyItemsDictionary, True, True))
 
         Dim EventsPropertyItemsDictionary As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
-        EventsPropertyItemsDictionary.Add(61, New ValnoTix.Types.propertyItem("Open", GetLangItem("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_CheckBox, Nothing, False, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, GetLangItem("ToolTip", "OPENVARIABLE", Nothing), False))
+        EventsPropertyItemsDictionary.Add(61, New ValnoTix.Types.propertyItem("Open", GetLangItem("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, False, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, GetLangItem("ToolTip", "OPENVARIABLE", Nothing), False))
 
         MainPropertyGroupsDictionary.Add(6, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_EVPROPERTYGROUP", Nothing), EventsPropertyItemsDictionary, True, True))
 
@@ -106,7 +106,7 @@ Public Class VirtualChannelsControl
         t2.Name = "Notes"
         t2.Font = New System.Drawing.Font(t2.Font.FontFamily, t2.Font.Size * VirtualChannelsBar.FontScale)
         ' The notes height follows the scaled font. For example, a 9pt font gives 90.
-        NotesPropertyItemsDictionary.Add(70, New ValnoTix.Types.propertyItem("Notes", GetLangItem("frmDeviceEditor", "LABEL_C_NOTES", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_MultiLineTextBox, t2, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, CInt(t2.Font.Size * 10), Double.NaN, Double.NaN, "", False))
+        NotesPropertyItemsDictionary.Add(70, New ValnoTix.Types.propertyItem("Notes", GetLangItem("frmDeviceEditor", "LABEL_C_NOTES", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.TEXT, t2, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, CInt(t2.Font.Size * 10), Double.NaN, Double.NaN, "", False))
 
         MainPropertyGroupsDictionary.Add(7, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NOTESGROUP", Nothing), NotesPropertyItemsDictionary, True, True))
 
@@ -180,7 +180,7 @@ Public Class VirtualChannelsControl
                     ' Copy changes to base management tables structure.
                     Select Case ItemProperty.PropertyItemType
 
-                        Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_MultiLineTextBox
+                        Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.TEXT
 
                             ' Event handler for specific controls within the properties bar.
                             '----------------------------------------------------------------
@@ -211,7 +211,7 @@ Public Class VirtualChannelsControl
 
                             End Select
 
-                        Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_LabelString
+                        Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.LABEL
 
                             Dim VALORE As String = CStr(EventItemProperty) ' stringa
 
@@ -245,7 +245,7 @@ Public Class VirtualChannelsControl
                                 VirtualChannelsBar.ChangeItem(ItemPropertyID, Nothing, VALORE, Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
                             End If
 
-                        Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.PropertyItem_CheckBox
+                        Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX
 
                             Dim VALORE As Boolean = CBool(EventItemProperty) ' bool
 
@@ -325,7 +325,7 @@ Public Class VirtualChannelsControl
     Public Sub Edit_Scaling_Code()
 
         If PERMETTI_CARICA_TABELLE_ Then
-            MAIN_FORM.MainTabs.SelectedTab = MAIN_FORM.MainTabs.TabPages("TabPageScalings")
+            frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageScalings")
 
             For I As Integer = 0 To WHICH_SHEET().ScalingsNavigator.BindingSource.Count - 1
                 Dim RiferimentoRecordBase_ As System.Data.DataRow = CType(WHICH_SHEET().ScalingsNavigator.BindingSource.List(I), System.Data.DataRowView).Row
@@ -341,7 +341,7 @@ Public Class VirtualChannelsControl
         ' Reloading this page always turns automatic validation back on.
         If Not VABUONOQUESTO Then
             VABUONOQUESTO = True
-            MAIN_FORM.AutomaticValidationIsEnabled.Checked = VABUONOQUESTO
+            frmDeviceEditor.AutomaticValidationIsEnabled.Checked = VABUONOQUESTO
         End If
 
         Dim INDICE_RECORD_CHE_SICURAMENTE_C_È_ As Integer = INDICE_RECORD_CANALE_VIRTUALE_CORRENTE()
@@ -645,7 +645,7 @@ Public Class VirtualChannelsControl
         MAXVirtualChannel = DeviceDataSet.Tables(padr_e).Rows.Count - 1
         ' The main form stays disabled until the report and the count message have been shown at
         ' the end of this method.
-        MAIN_FORM.Enabled = False
+        frmDeviceEditor.Enabled = False
         For Each sorgrgenteVirtualChannels As DataRow In ds.Tables(padr_e).Rows
 
             ' Each new row is added to the table at once, so a repeated ID later in the same
@@ -888,7 +888,7 @@ Public Class VirtualChannelsControl
         Stringataaaa_(0) = Trim(Str(contatore_record_Virtualchannels_inseriti))
         Stringataaaa_(1) = ""
         Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 59, Stringataaaa_)
-        MAIN_FORM.Enabled = True
+        frmDeviceEditor.Enabled = True
 
     End Sub
 #End Region
@@ -988,7 +988,7 @@ Public Class VirtualChannelsControl
             Exit Sub
         End If
 
-        MAIN_FORM.Enabled = False
+        frmDeviceEditor.Enabled = False
         Dim dt_sorgente As System.Data.DataTable = DeviceDataSet.Tables("VirtualChannels").Copy
         DataSetUtilitiesModule.CopyTables(DeviceDataSet.Tables("VirtualChannels"), dt_sorgente, "")
 
@@ -1000,7 +1000,7 @@ Public Class VirtualChannelsControl
         ' marked modified separately on the line above.
         DeviceDataSet.Tables("VirtualChannels").AcceptChanges()
         DIM_REALE_TABELLEBase()
-        MAIN_FORM.Enabled = True
+        frmDeviceEditor.Enabled = True
 
     End Sub
 

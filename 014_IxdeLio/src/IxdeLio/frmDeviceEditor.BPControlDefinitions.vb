@@ -81,7 +81,7 @@ Partial Public Class BpControl
         ' error first appears.
         old_prefixStatus = True
 
-        Carico_lingua_form(rm, cultureInfo, Me, DeviceEditorMainForm.Name, True)
+        Carico_lingua_form(rm, cultureInfo, Me, frmDeviceEditor.Name, True)
 
         '###### Monotonicity ##########################################################################################
         MonoNameList.Clear()
@@ -117,13 +117,13 @@ Partial Public Class BpControl
         ' The dictionary keys are item IDs used later by ChangeItem, SetItemIsInError and
         ' GetItemIsInError. Changing a key means changing every numeric reference to it in this
         ' class.
-        BpItems.Add(96, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "FactoryName", GetLangItem("frmDeviceEditor", "LABEL_CH_FACTORYNAME"), PROPERTYCONTROL_ITEMTYPE.EditSelectRowControl, FactoryNameCtl, Nothing, Nothing, True, False, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        BpItems.Add(90, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Label", GetLangItem("frmDeviceEditor", "LABEL_C_LABEL"), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, False, False, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        BpItems.Add(96, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "FactoryName", GetLangItem("frmDeviceEditor", "LABEL_CH_FACTORYNAME"), PROPERTYCONTROL_ITEMTYPE.CUSTOM, FactoryNameCtl, Nothing, Nothing, True, False, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        BpItems.Add(90, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Label", GetLangItem("frmDeviceEditor", "LABEL_C_LABEL"), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, False, False, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
 
         ' The point count is limited to 1..65535 through the item's minimum and maximum.
         Dim MinDefault As Double = 1
         Dim MaxDefault As Double = 65535
-        BpItems.Add(91, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Count", GetLangItem("frmDeviceEditor", "LABEL_C_BPCOUNT"), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, False, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, MinDefault, MaxDefault, "", False))
+        BpItems.Add(91, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Count", GetLangItem("frmDeviceEditor", "LABEL_C_BPCOUNT"), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, True, False, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, MinDefault, MaxDefault, "", False))
 
         Dim IncrementSelectedCtl As New ValnoTix.EditSelectRowControl
         IncrementSelectedCtl.Name = "IncrementID"
@@ -133,7 +133,7 @@ Partial Public Class BpControl
         IncrementSelectedCtl.Select.Visible = True
         Me.ToolTip1.SetToolTip(IncrementSelectedCtl.Edit, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_GO_TO_INCREMENT"))
         Me.ToolTip1.SetToolTip(IncrementSelectedCtl.Select, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_INCREMENT_LIST"))
-        BpItems.Add(95, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "IncrementID", GetLangItem("frmDeviceEditor", "LABEL_X_USEDINCREMENTID"), PROPERTYCONTROL_ITEMTYPE.EditSelectRowControl, IncrementSelectedCtl, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        BpItems.Add(95, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "IncrementID", GetLangItem("frmDeviceEditor", "LABEL_X_USEDINCREMENTID"), PROPERTYCONTROL_ITEMTYPE.CUSTOM, IncrementSelectedCtl, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
 
         BpItems.Add(92, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Monotonicity", GetLangItem("frmDeviceEditor", "LABEL_C_MONO"), PROPERTYCONTROL_ITEMTYPE.Combobox, Nothing, Nothing, MonoNameList, False, True, BpBar.EnabledControlForeColor, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
         mypropertyGroups.Add(0, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_MAINPROPERTYGROUP"), BpItems, True, True))
@@ -152,17 +152,17 @@ Partial Public Class BpControl
 
         ' Scaling and formula share this one item. The event name tells which of its buttons was
         ' used.
-        ScalingsItems.Add(20, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "ScalingOrFormulaID", GetLangItem("frmDeviceEditor", "LABEL_C_SCALINGID"), PROPERTYCONTROL_ITEMTYPE.EditSelectRowControl, myScalingsSelectedCtl, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        ScalingsItems.Add(21, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Min", GetLangItem("frmDeviceEditor", "LABEL_C_MIN"), PROPERTYCONTROL_ITEMTYPE.ReadOnlyTextBox, Nothing, Nothing, Nothing, False, True, BpBar.EnabledControlForeColor, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        ScalingsItems.Add(22, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "MinEdit", GetLangItem("frmDeviceEditor", "LABEL_C_MINEDIT"), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        ScalingsItems.Add(25, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "MaxEdit", GetLangItem("frmDeviceEditor", "LABEL_C_MAXEDIT"), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        ScalingsItems.Add(26, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Max", GetLangItem("frmDeviceEditor", "LABEL_C_MAX"), PROPERTYCONTROL_ITEMTYPE.ReadOnlyTextBox, Nothing, Nothing, Nothing, False, True, BpBar.EnabledControlForeColor, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        ScalingsItems.Add(20, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "ScalingOrFormulaID", GetLangItem("frmDeviceEditor", "LABEL_C_SCALINGID"), PROPERTYCONTROL_ITEMTYPE.CUSTOM, myScalingsSelectedCtl, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        ScalingsItems.Add(21, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Min", GetLangItem("frmDeviceEditor", "LABEL_C_MIN"), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, False, True, BpBar.EnabledControlForeColor, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        ScalingsItems.Add(22, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "MinEdit", GetLangItem("frmDeviceEditor", "LABEL_C_MINEDIT"), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        ScalingsItems.Add(25, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "MaxEdit", GetLangItem("frmDeviceEditor", "LABEL_C_MAXEDIT"), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        ScalingsItems.Add(26, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Max", GetLangItem("frmDeviceEditor", "LABEL_C_MAX"), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, False, True, BpBar.EnabledControlForeColor, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
         mypropertyGroups.Add(2, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_ENGPROPERTYGROUP"), ScalingsItems, True, True))
 
         '###### gruppo ui #############################################################################################
         Dim UIItems As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
-        UIItems.Add(33, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Format", GetLangItem("frmDeviceEditor", "LABEL_C_FORMAT"), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        UIItems.Add(34, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Unit", GetLangItem("frmDeviceEditor", "LABEL_C_UNIT"), PROPERTYCONTROL_ITEMTYPE.TextBox, Nothing, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        UIItems.Add(33, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Format", GetLangItem("frmDeviceEditor", "LABEL_C_FORMAT"), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        UIItems.Add(34, New ValnoTix.Types.propertyItem(PrefissoCalibrations & "Unit", GetLangItem("frmDeviceEditor", "LABEL_C_UNIT"), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
         mypropertyGroups.Add(3, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_UIPROPERTYGROUP"), UIItems, True, True))
 
         '###### gruppo reference channel #############################################################################
@@ -173,10 +173,10 @@ Partial Public Class BpControl
         ReferenceChannelCtl.Select.Visible = True
         ReferenceChannelCtl.Clear.Visible = True
         ReferenceChannelCtl.Edit.Visible = False
-        cItem.Add(93, New propertyItem(PrefissoCalibrations & "ReferenceChannel", GetLangItem("frmDeviceEditor", "LABEL_C_REFERENCECHANNEL"), PROPERTYCONTROL_ITEMTYPE.EditSelectRowControl, ReferenceChannelCtl, Nothing, Nothing, False, False, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        cItem.Add(93, New propertyItem(PrefissoCalibrations & "ReferenceChannel", GetLangItem("frmDeviceEditor", "LABEL_C_REFERENCECHANNEL"), PROPERTYCONTROL_ITEMTYPE.CUSTOM, ReferenceChannelCtl, Nothing, Nothing, False, False, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
         ' This item has an empty name, so the event handler ignores it. It is only updated from
         ' code.
-        cItem.Add(94, New propertyItem("", GetLangItem("frmDeviceEditor", "LABEL_C_REFERENCECHANNELSCALING"), PROPERTYCONTROL_ITEMTYPE.ReadOnlyTextBox, Nothing, Nothing, Nothing, False, False, BpBar.EnabledControlForeColor, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        cItem.Add(94, New propertyItem("", GetLangItem("frmDeviceEditor", "LABEL_C_REFERENCECHANNELSCALING"), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, False, False, BpBar.EnabledControlForeColor, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
         mypropertyGroups.Add(8, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_REFERENCECHANNELPROPERTYGROUP"), cItem, True, True))
 
         '###### finalizziamo l'add dei group ##########################################################################
@@ -219,7 +219,7 @@ Partial Public Class BpControl
         If Item.Enabled = False Then Exit Sub
 
         Select Case Item.PropertyItemType
-            Case PROPERTYCONTROL_ITEMTYPE.EditSelectRowControl
+            Case PROPERTYCONTROL_ITEMTYPE.CUSTOM
                 Dim orig_item_value As String = StringaNonNull(Item_value)
                 Dim item_name As String = Item.Name
 
@@ -264,7 +264,7 @@ Partial Public Class BpControl
                                     If CStr(Me.GetBindingSource.Row(PrefissoCalibrations & "IncrementID")) <> orig_item_value Then
                                         Me.BpBar.ChangeItem(ItemID, Nothing, orig_item_value, Nothing, Not AsseCondivisoBool, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
                                         Me.GetBindingSource.Row(PrefissoCalibrations & "IncrementID") = orig_item_value
-                                        EditSession.AcceptChanges()
+                                        DeviceDataSet.AcceptChanges()
                                         UpdateDB(True)
                                         VerificaCorrettezzaIncrements()
                                         mot_to_reload_ig_array = True
@@ -349,7 +349,7 @@ Partial Public Class BpControl
                                         ' again.
                                         If orig_item_value <> old_scaling_val Then
                                             Me.GetBindingSource.Row(PrefissoCalibrations & "FormulaID") = orig_item_value
-                                            EditSession.AcceptChanges()
+                                            DeviceDataSet.AcceptChanges()
                                             UpdateDB(True)
                                             Dim testslcc As New ValnoTix.EditSelectScalingAndFormulaRowControl
                                             BpBar.ChangeItem(ItemID, testslcc, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
@@ -379,7 +379,7 @@ Partial Public Class BpControl
                     Case Else
                 End Select
 
-            Case PROPERTYCONTROL_ITEMTYPE.TextBox
+            Case PROPERTYCONTROL_ITEMTYPE.TEXT
                 Dim mytext As String = CStr(Item_value)
                 ' For Double columns, the text is parsed, passed through GET_range_variabile, and
                 ' rewritten in round-trip form before it is stored.
@@ -548,7 +548,7 @@ Partial Public Class BpControl
             End If
 
             mylist.My_ColumnNameToSort = ""
-            mylist.My_List = EditSession.Tables("Channels").Copy
+            mylist.My_List = DeviceDataSet.Tables("Channels").Copy
             DataTableSelect(mylist.My_List, myrowfilter, "FactoryName")
             mylist.My_ColumnNamesToShowInTheVariableList = New String(0, 1) {{"FactoryName", GetLangItem("frmDeviceEditor", "LABEL_C_FACTORYNAME")}}
             mylist.CaricaValori()
@@ -570,9 +570,9 @@ Partial Public Class BpControl
                 ' Single quotes are doubled so that names containing an apostrophe keep the filter
                 ' expression valid. The list above does not require an Address, so a picked
                 ' channel without one yields no rows and nothing changes.
-                myRows = EditSession.Tables("Channels").Select("(FactoryName = '" & test.Replace("'", "''") & "') AND (Address <> '') AND (Validated=true)")
+                myRows = DeviceDataSet.Tables("Channels").Select("(FactoryName = '" & test.Replace("'", "''") & "') AND (Address <> '') AND (Validated=true)")
             Else
-                myRows = EditSession.Tables("Channels").Select("(FactoryName = '" & test.Replace("'", "''") & "') AND (Address <> '') AND " & mystringatipovarconfilter & " AND (Validated=true)")
+                myRows = DeviceDataSet.Tables("Channels").Select("(FactoryName = '" & test.Replace("'", "''") & "') AND (Address <> '') AND " & mystringatipovarconfilter & " AND (Validated=true)")
             End If
 
             ' The number of rows left after this call decides the outcome. With none, the method
@@ -611,7 +611,7 @@ Partial Public Class BpControl
 
                 If Trim(mystringa) <> "" Then
                     test = Trim(mystringa)
-                    myRows = EditSession.Tables("Channels").Select("TabAdr=" & Trim(Str(test)))
+                    myRows = DeviceDataSet.Tables("Channels").Select("TabAdr=" & Trim(Str(test)))
                 Else
                     Array.Resize(myRows, 0)
                     test = ""
@@ -919,7 +919,7 @@ Partial Public Class BpControl
                 oggi_e_stringa_sqlextfilter = oggi_e_stringa_sqlextfilter & " AND " & mystringatovedere & " AND (Validated=true)"
             End If
 
-            Dim myrowsdr() As DataRow = EditSession.Tables("Channels").Select(oggi_e_stringa_sqlextfilter) 'calcolo rows ref channel
+            Dim myrowsdr() As DataRow = DeviceDataSet.Tables("Channels").Select(oggi_e_stringa_sqlextfilter) 'calcolo rows ref channel
             RiduciRigheInBaseACase2(myrowsdr, "FactoryName", ref_chan_nome_selected, True)
 
             ' A scaling is shown only when exactly one validated channel with an address matches.
@@ -936,7 +936,7 @@ Partial Public Class BpControl
         Else
             If IsNumeric(ref_chan_nome_selected) Then
                 ' Without SQL, the first row with that TabAdr is used.
-                Dim myrowsdr_selected() As DataRow = EditSession.Tables("Channels").Select("TabAdr=" & ref_chan_nome_selected)
+                Dim myrowsdr_selected() As DataRow = DeviceDataSet.Tables("Channels").Select("TabAdr=" & ref_chan_nome_selected)
                 If myrowsdr_selected.Length > 0 Then
                     Dim scaling_scaling_or_formulaid_rif_chan As String = myrowsdr_selected(0).Item("Channel_ScalingID")
                     If scaling_scaling_or_formulaid_rif_chan = a_x_scalingid Then
@@ -1026,7 +1026,7 @@ Partial Public Class BpControl
                     Else
                         oggi_e_stringa_sqlextfilter = oggi_e_stringa_sqlextfilter & " AND " & mystringatovedere & " AND (Validated=true)"
                     End If
-                    Dim myrowsdr() As DataRow = EditSession.Tables("Channels").Select(oggi_e_stringa_sqlextfilter)
+                    Dim myrowsdr() As DataRow = DeviceDataSet.Tables("Channels").Select(oggi_e_stringa_sqlextfilter)
                     RiduciRigheInBaseACase2(myrowsdr, "FactoryName", ref_chan_nome_selected, True)
                     If myrowsdr.Length <> 1 Then
                         BpBar.SetItemIsInError(93, True) ' nessun canale o piu canali con lo stesso nome
@@ -1036,7 +1036,7 @@ Partial Public Class BpControl
                     End If
                 Else
                     If IsNumeric(ref_chan_nome_selected) Then
-                        Dim myrowsdr() As DataRow = EditSession.Tables("Channels").Select("TabAdr = " & ref_chan_nome_selected)
+                        Dim myrowsdr() As DataRow = DeviceDataSet.Tables("Channels").Select("TabAdr = " & ref_chan_nome_selected)
                         If myrowsdr.Length = 0 Then
                             BpBar.SetItemIsInError(93, True)
                             Me.BpBar.ChangeItem(94, Nothing, "", Nothing, False, True, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
@@ -1156,7 +1156,7 @@ Partial Public Class BpControl
     Private Sub Dafaiscalingoformula(ByVal idora As String)
 
         If Me.CurrentBPUsesFormula() = False Then
-            DeviceEditorMainForm.MainTabs.SelectedTab = DeviceEditorMainForm.MainTabs.TabPages("TabPageScalings")
+            frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageScalings")
             Dim x As Integer
             For x = 0 To Scalings_InstancePtr().ScalingsNavigator.BindingSource.Count - 1
                 Dim currentcmdsqlrow As DataRow = DirectCast(Scalings_InstancePtr().ScalingsNavigator.BindingSource.List(x), DataRowView).Row
@@ -1166,7 +1166,7 @@ Partial Public Class BpControl
                 End If
             Next
         Else
-            DeviceEditorMainForm.TabCalibrationsObjects.SelectedTab = DeviceEditorMainForm.TabCalibrationsObjects.TabPages("TabPageCalibrationFormulas")
+            frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationFormulas")
             Dim x As Integer
             For x = 0 To Formulas_InstancePtr().Formulas_Navigator.BindingSource.Count - 1
                 Dim currentcmdsqlrow As DataRow = DirectCast(Formulas_InstancePtr().Formulas_Navigator.BindingSource.List(x), DataRowView).Row
@@ -1250,7 +1250,7 @@ Partial Public Class BpControl
             mylist.My_RecordsCount = 0
             mylist.My_Record = Nothing
             mylist.My_List = New DataTable
-            mylist.My_List = EditSession.Tables("CalibrationSharedAxes").Copy
+            mylist.My_List = DeviceDataSet.Tables("CalibrationSharedAxes").Copy
             mylist.My_Rowfilter = "(FactoryName <> '') AND (Validated=true) AND (CalibrationTypeID='" & NUM_CalTyp & "')"
             mylist.My_ColumnNameToSort = "FactoryName"
 
@@ -1270,7 +1270,7 @@ Partial Public Class BpControl
                 Exit Sub
             End If
 
-            myRows = EditSession.Tables("CalibrationSharedAxes").Select("(FactoryName = '" & mystringatok.Replace("'", "''") & "') AND (Address <> '') AND (Validated=true) AND (CalibrationTypeID='" & NUM_CalTyp & "')")
+            myRows = DeviceDataSet.Tables("CalibrationSharedAxes").Select("(FactoryName = '" & mystringatok.Replace("'", "''") & "') AND (Address <> '') AND (Validated=true) AND (CalibrationTypeID='" & NUM_CalTyp & "')")
 
             RiduciRigheInBaseACase2(myRows, "FactoryName", mystringatok, True)
             Dim numrowstrovate As Integer = myRows.Length
@@ -1334,7 +1334,7 @@ Partial Public Class BpControl
     ''' The argument is only read, never assigned.
     ''' </summary>
     Private Sub VaiAllIncrement(ByRef e As String)
-        DeviceEditorMainForm.MainTabs.SelectedTab = DeviceEditorMainForm.MainTabs.TabPages("TabPageIncrements")
+        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageIncrements")
         Dim x As Integer
         For x = 0 To Increments_InstancePtr().IncrementsNavigator.BindingSource.Count - 1
             Dim currentcmdsqlrow As DataRow = DirectCast(Increments_InstancePtr().IncrementsNavigator.BindingSource.List(x), DataRowView).Row
@@ -1461,7 +1461,7 @@ Partial Public Class BpControl
                     Try
 
                         Dim ConvertTo_myscaling_can_MIN As New ScaleConverter
-                        GetScalingParameters(DirectCast(bak_mybindingnavigator.BindingSource.Current, DataRowView).Row, EditSession.Tables("CalibrationScalings"), prefisso + "ScalingID", ConvertTo_myscaling_can_MIN)
+                        GetScalingParameters(DirectCast(bak_mybindingnavigator.BindingSource.Current, DataRowView).Row, DeviceDataSet.Tables("CalibrationScalings"), prefisso + "ScalingID", ConvertTo_myscaling_can_MIN)
                         Dim Nbyte_MIN As Integer = CType(DirectCast(bak_mybindingnavigator.BindingSource.Current, DataRowView).Row("NByteSinglevalue"), Integer)
                         Dim Sign_MIN As Boolean = CType(DirectCast(bak_mybindingnavigator.BindingSource.Current, DataRowView).Row("Signed"), Boolean)
                         Dim overflow_MIN As Boolean

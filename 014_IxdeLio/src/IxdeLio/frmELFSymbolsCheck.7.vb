@@ -39,7 +39,7 @@ Partial Public Class FrmELFSymbolsCheck
             Else
                 SelectedCalibrationTypeName.DefaultView.RowFilter = "CalibrationTypeID='" + SelectedTable + "'"
                 Dim selectedrow As DataRow()
-                selectedrow = myObjects.DBPlusCorrectedDefinitionData.Tables("CalibrationTypes").Select("ID = '" + SelectedTable + "'")
+                selectedrow = DeviceDataSet.Tables("CalibrationTypes").Select("ID = '" + SelectedTable + "'")
                 If selectedrow.Length = 1 Then
                     Try
                         SelectedTableStartAddress = CLng(ValTollerante_EsaDecSeparatori(selectedrow(0)("Address"), False))

@@ -46,9 +46,9 @@ Partial Friend Class frmDeviceEditor
         Dim DataCurrElf As String = ""
         ' Row 0 of ELFData must exist, because only the date read below is guarded. If the date
         ' can't be read, DataAttuale stays empty, and the date is then treated as changed.
-        DescAttuale = UCase(CStr(CurrProject.Tables("ELFData").Rows(0)("ELFName")))
+        DescAttuale = UCase(CStr(DeviceDataSet.Tables("ELFData").Rows(0)("ELFName")))
         Try
-            DataAttuale = CStr(CurrProject.Tables("ELFData").Rows(0)("ELFDate"))
+            DataAttuale = CStr(DeviceDataSet.Tables("ELFData").Rows(0)("ELFDate"))
         Catch ex As Exception
             SuperDebugPrint(ex.Message)
         End Try
@@ -105,7 +105,7 @@ Partial Friend Class frmDeviceEditor
         'Caricamento classe elf 
         Dim ErrorString As String = ""
         Dim ErrorNumber As Long
-        Dim resultBool As Boolean = ElfClassObject.LoadElfForValidation(AutomaticValidation, [ELFName], GetSupportedFunctionsFromSampleDll(), SelectElfFile_UseCurrentName(), GetValidationStructures(False), GetElfInfo(CurrProject), "", 0, ErrorString, ErrorNumber)
+        Dim resultBool As Boolean = ElfClassObject.LoadElfForValidation(AutomaticValidation, [ELFName], GetSupportedFunctionsFromSampleDll(), SelectElfFile_UseCurrentName(), GetValidationStructures(False), GetElfInfo(DeviceDataSet), "", 0, ErrorString, ErrorNumber)
         Dim UnitIndexAggiornato As Boolean
 
         If resultBool Then
@@ -114,11 +114,11 @@ Partial Friend Class frmDeviceEditor
 
             If SetActualElfFileName(ELFNameAttuale, True) Then
                 If DescAttuale <> ELFNameAttuale Then
-                    CurrProject.Tables("ELFData").Rows(0)("ELFName") = ELFNameAttuale
+                    DeviceDataSet.Tables("ELFData").Rows(0)("ELFName") = ELFNameAttuale
                     Call SetCurrProjectModified(True)
                 End If
                 If DataAttuale <> DataCurrElf Then
-                    CurrProject.Tables("ELFData").Rows(0)("ELFDate") = DataFormattata(FileDateTime([ELFName]))
+                    DeviceDataSet.Tables("ELFData").Rows(0)("ELFDate") = DataFormattata(FileDateTime([ELFName]))
                     Call SetCurrProjectModified(True)
                 End If
                 Call AggiornaUnitIndex(DeviceNameSorgente_UnitIndex, UnitIndexAggiornato)
@@ -160,7 +160,7 @@ Partial Friend Class frmDeviceEditor
                     Dim DeviceIsEncryptedRsa As Boolean
                     SharedData.GetDeviceIsEncrypted(CurrentElfDBIndex, DeviceIsEncrypted, DeviceIsEncryptedRsa)
 
-                    SharedData.MyWriteXML_device_DeviceFileName(MainFrmObject, ActiveRdmDevInterface, CurrProject, SharedData.GetDevice_PathAndCompleteName(CurrentElfDBIndex), SharedData.GetDevice_BaseNameFromDeviceDatabaseIndex(CurrentElfDBIndex), DeviceIsEncrypted, False, False, "", False, False)
+                    SharedData.MyWriteXML_device_DeviceFileName(MainFrmObject, ActiveRdmDevInterface, DeviceDataSet, SharedData.GetDevice_PathAndCompleteName(CurrentElfDBIndex), SharedData.GetDevice_BaseNameFromDeviceDatabaseIndex(CurrentElfDBIndex), DeviceIsEncrypted, False, False, "", False, False)
 
                     '6) SQL solo x Descrizione; riassegnare SOLO x solo x Descrizione 
                     SharedData.LoadDeviceList(MainFrmObject, ActiveRdmDevInterface, ConnectionString, IxdeLio.EditorElaborazioneTabCanModule.GetELFCodesAndPaths(), False, False, DbAbsName)
@@ -178,7 +178,7 @@ Partial Friend Class frmDeviceEditor
                         End If
                     Next
                     ' The writes above count as saved, so the project is marked unchanged.
-                    CurrProject.AcceptChanges()
+                    DeviceDataSet.AcceptChanges()
                     Call SetCurrProjectModified(False)
 
                     '7) aggiornamento forzato DescToSHow
@@ -267,7 +267,7 @@ Partial Friend Class frmDeviceEditor
 
         ' Choosing Cancel in the save prompt aborts the close and returns False. Any other answer
         ' lets the close go ahead.
-        If CurrProject.HasChanges() Or ProjectIsModified() Then
+        If DeviceDataSet.HasChanges() Or ProjectIsModified() Then
             If AskSaveProject() = MsgBoxResult.Cancel Then Return False
         End If
 
@@ -286,7 +286,7 @@ Partial Friend Class frmDeviceEditor
         Call SendDebugMessage(3, "SAVESC1" & Str(My.Computer.Clock.TickCount / 1000))
 
         '*** reset ClearAll(); rimanda AcceptChanges() e Dispose() ***
-        CurrProject.AcceptChanges()
+        DeviceDataSet.AcceptChanges()
         CurrProject.Dispose()
         Call SetCurrProjectModified(False)
         Call SendDebugMessage(3, "SAVESC2" & Str(My.Computer.Clock.TickCount / 1000))

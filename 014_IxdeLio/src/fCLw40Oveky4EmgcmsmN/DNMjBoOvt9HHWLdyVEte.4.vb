@@ -42,9 +42,9 @@ Partial Friend Class frmDeviceEditor
         If Not IsELFOriented Then
 
             ' Row 0 of TabCan and of ELFData must exist. Every read here uses it without a check.
-            DescrizioneDiTabCan.Text = ChannelGlobalDS.Tables("TabCan").Rows(0).Item("Descrizione")
+            DescrizioneDiTabCan.Text = DeviceDataSet.Tables("TabCan").Rows(0).Item("Descrizione")
 
-            TitoloModificaDes(ChannelGlobalDS.Tables("TabCan").Rows(0).Item("Descrizione"))
+            TitoloModificaDes(DeviceDataSet.Tables("TabCan").Rows(0).Item("Descrizione"))
 
             'Visualizzazione del Tab
             ElfMainDataLayout.Visible = True
@@ -80,8 +80,8 @@ Partial Friend Class frmDeviceEditor
             ' The description is written and the configuration flagged as changed only when the
             ' value actually differs, so a plain refresh leaves Tabmodificato alone. Messaggio
             ' collects the name of each changed item.
-            If CStr(ChannelGlobalDS.Tables("TabCan").Rows(0).Item("Descrizione")) <> TabCanTypeList(CurrentSpecificSourceTabCanIndex).SourceIDValue Then
-                ChannelGlobalDS.Tables("TabCan").Rows(0).Item("Descrizione") = TabCanTypeList(CurrentSpecificSourceTabCanIndex).SourceIDValue
+            If CStr(DeviceDataSet.Tables("TabCan").Rows(0).Item("Descrizione")) <> TabCanTypeList(CurrentSpecificSourceTabCanIndex).SourceIDValue Then
+                DeviceDataSet.Tables("TabCan").Rows(0).Item("Descrizione") = TabCanTypeList(CurrentSpecificSourceTabCanIndex).SourceIDValue
 
                 MetteQuiLeProceduredaFareTabModificato(True)
                 Tabmodificato = True
@@ -98,13 +98,13 @@ Partial Friend Class frmDeviceEditor
 
             Dim ELFDateVar As DateTime
 
-            ElfNameBox.Text = StringaNonNull(ChannelGlobalDS.Tables("ELFData").Rows(0), "ELFName")
+            ElfNameBox.Text = StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName")
 
             ' The date is taken from ELFData only when the kernel self-description is mandatory
             ' and the column exists. Otherwise the file's last-modified time is used and the box
             ' stays empty.
-            If KernelSelfDescrizioneMandatorio And ChannelGlobalDS.Tables("ELFData").Columns.Contains("ELFDate") Then
-                Dim _ELFDate As String = ChannelGlobalDS.Tables("ELFData").Rows(0).Item("ELFDate")
+            If KernelSelfDescrizioneMandatorio And DeviceDataSet.Tables("ELFData").Columns.Contains("ELFDate") Then
+                Dim _ELFDate As String = DeviceDataSet.Tables("ELFData").Rows(0).Item("ELFDate")
                 ELFDateVar = GetDateFromSwedishString(_ELFDate)
                 If _ELFDate = "" Then
                 Else
@@ -116,10 +116,10 @@ Partial Friend Class frmDeviceEditor
             Else
 
                 ' If it doesn't... The ELFDate is recovered ...
-                If IO.File.Exists(GetElfFullPath(StringaNonNull(ChannelGlobalDS.Tables("ELFData").Rows(0), "ELFName"))) Then
+                If IO.File.Exists(GetElfFullPath(StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName"))) Then
 
                     ' ... From the 'last modified' property of the file
-                    ELFDateVar = FileDateTime(GetElfFullPath(StringaNonNull(ChannelGlobalDS.Tables("ELFData").Rows(0), "ELFName")))
+                    ELFDateVar = FileDateTime(GetElfFullPath(StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName")))
                 End If
                 ELFDateBox.Text = ""
 
@@ -131,7 +131,7 @@ Partial Friend Class frmDeviceEditor
             ' _trovato is read after this call. When it is true the date box turns red, otherwise
             ' it stays white. If no date was recovered above, ELFDateVar is still the default
             ' DateTime here.
-            If Not ELFExists(GetElfFullPath(StringaNonNull(ChannelGlobalDS.Tables("ELFData").Rows(0), "ELFName")), ELFDateVar, _trovato, KernelSelfDescrizioneMandatorio) Then
+            If Not ELFExists(GetElfFullPath(StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName")), ELFDateVar, _trovato, KernelSelfDescrizioneMandatorio) Then
                 ' ... let's proper set the ELFName and ELFDate TextBoxes...
                 ExclusionsGroup.Visible = False
                 InclusionsGroup.Visible = False
@@ -141,7 +141,7 @@ Partial Friend Class frmDeviceEditor
 
                     ELFDateBox.BackColor = Color.Red
 
-                    Dim _tempArray() As String = {GetElfFullPath(StringaNonNull(ChannelGlobalDS.Tables("ELFData").Rows(0), "ELFName"))}
+                    Dim _tempArray() As String = {GetElfFullPath(StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName"))}
                     ToolTip1.SetToolTip(ELFDateBox, "")
 
                 Else
@@ -169,16 +169,16 @@ Partial Friend Class frmDeviceEditor
             ' which happens only when ELFExists succeeded.
             validaIstantaneo.Visible = Me.StatoELF.Enabled
 
-            ElfStringIDNameBox.Text = StringaNonNull(ChannelGlobalDS.Tables("ELFData").Rows(0), "ELFIDStringName")
+            ElfStringIDNameBox.Text = StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFIDStringName")
             Dim _errore As String = ""
             Dim _addr As UInt64 = 0
-            If GetOfflineAddressFromContent(IsELFOriented, StringaNonNull(ChannelGlobalDS.Tables("ELFData").Rows(0), "ELFIDStringAddress"), _errore, _addr, -1) Then
+            If GetOfflineAddressFromContent(IsELFOriented, StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFIDStringAddress"), _errore, _addr, -1) Then
                 If _addr >= 0 Then
                     ElfStringIDAddress.Text = "0x" & FixedSizeAddressHex(_addr, 4)
                 End If
             End If
-            ElfStringIDSize.Text = "[" & StringaNonNull(ChannelGlobalDS.Tables("ELFData").Rows(0), "ELFIDStringSize") & "]"
-            ElfIdBox.Text = StringaNonNull(ChannelGlobalDS.Tables("ELFData").Rows(0), "ELFIDStringValue")
+            ElfStringIDSize.Text = "[" & StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFIDStringSize") & "]"
+            ElfIdBox.Text = StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFIDStringValue")
 
             ' In ELF mode the description always follows the ID string value, replacing the one
             ' set from TabCanTypeList above.
@@ -187,20 +187,20 @@ Partial Friend Class frmDeviceEditor
 
             ' These ELFData columns are read without StringaNonNull, so they must hold non-null
             ' values of the right type.
-            AutomaticValidationIsRequiredByUser.Checked = ChannelGlobalDS.Tables("ELFData").Rows(0).Item("AutomaticValidation")
+            AutomaticValidationIsRequiredByUser.Checked = DeviceDataSet.Tables("ELFData").Rows(0).Item("AutomaticValidation")
             AutomaticValidationIsEnabled.Checked = EnableAutomaticValidation
             ' Older files may lack these columns. In that case the controls keep their previous
             ' contents.
-            If ChannelGlobalDS.Tables("ELFData").Columns.Contains("ExcludedPrefixes") Then
-                ExcludedPrefixes.Text = ChannelGlobalDS.Tables("ELFData").Rows(0).Item("ExcludedPrefixes")
+            If DeviceDataSet.Tables("ELFData").Columns.Contains("ExcludedPrefixes") Then
+                ExcludedPrefixes.Text = DeviceDataSet.Tables("ELFData").Rows(0).Item("ExcludedPrefixes")
             End If
 
-            If ChannelGlobalDS.Tables("ELFData").Columns.Contains("IncludedAddressRanges") Then
-                IncludedAddressRanges.Text = ChannelGlobalDS.Tables("ELFData").Rows(0).Item("IncludedAddressRanges")
+            If DeviceDataSet.Tables("ELFData").Columns.Contains("IncludedAddressRanges") Then
+                IncludedAddressRanges.Text = DeviceDataSet.Tables("ELFData").Rows(0).Item("IncludedAddressRanges")
             End If
 
-            If ChannelGlobalDS.Tables("ELFData").Columns.Contains("UseIncludedAddressRanges") Then
-                useIncludedAddresses.Checked = ChannelGlobalDS.Tables("ELFData").Rows(0).Item("UseIncludedAddressRanges")
+            If DeviceDataSet.Tables("ELFData").Columns.Contains("UseIncludedAddressRanges") Then
+                useIncludedAddresses.Checked = DeviceDataSet.Tables("ELFData").Rows(0).Item("UseIncludedAddressRanges")
             End If
 
             ASAP2ToolStripMenuItem.Visible = EnableAsap2
@@ -258,7 +258,7 @@ Partial Friend Class frmDeviceEditor
         ' Writes happen only while EventiAbilitati is true, so checkbox changes made with events
         ' disabled leave ELFData and the modified flag untouched.
         If EventiAbilitati Then
-            ChannelGlobalDS.Tables("ELFData").Rows(0).Item("AutomaticValidation") = AutomaticValidationIsRequiredByUser.Checked
+            DeviceDataSet.Tables("ELFData").Rows(0).Item("AutomaticValidation") = AutomaticValidationIsRequiredByUser.Checked
             MetteQuiLeProceduredaFareTabModificato(True)
 
             ' After a Change of status of the ELFData, a validation is done (just doing it, since it is done only if a ChannelsNavigator.Enabled / VirtualChannelsNavigator.Enabled)
@@ -288,15 +288,15 @@ Partial Friend Class frmDeviceEditor
             ' The dialog only opens when the stored byte order differs from the checkbox.
             ' Reverting the boxes on "No" raises this event again, but the values then match, so
             ' the question is not repeated.
-            If CBool(ChannelGlobalDS.Tables("Microchip").Rows(0)("MC_LSBMSB")) <> LSBMSB.Checked Then
+            If CBool(DeviceDataSet.Tables("Microchip").Rows(0)("MC_LSBMSB")) <> LSBMSB.Checked Then
                 ' DefaultButton2 makes "No" the default answer, so the tables are only reordered
                 ' on an explicit "Yes".
                 If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 56, Nothing) = MsgBoxResult.Yes Then
-                    ChannelGlobalDS.Tables("Microchip").Rows(0)("MC_LSBMSB") = LSBMSB.Checked
+                    DeviceDataSet.Tables("Microchip").Rows(0)("MC_LSBMSB") = LSBMSB.Checked
                     ReOrderTheTables(CurrentSpecificSourceTabCanIndex, QuantiSonoLeEtichettechecON)
                     ValidazioneAutomatica()
                 Else
-                    LSBMSB.Checked = ChannelGlobalDS.Tables("Microchip").Rows(0)("MC_LSBMSB")
+                    LSBMSB.Checked = DeviceDataSet.Tables("Microchip").Rows(0)("MC_LSBMSB")
                     MSBLSB.Checked = Not (LSBMSB.Checked)
                 End If
             End If
@@ -359,7 +359,7 @@ Partial Friend Class frmDeviceEditor
 
             ' Both sides go through the same parse, so only the resulting numbers are compared,
             ' not the raw text. Blue marks a value that differs from the stored one.
-            If CalneZa.StringModule.ValTollerante_EsaDecSeparatori(ChannelGlobalDS.Tables("PrgProgrammerHeader").Rows(0)("KernelID")) = CalneZa.StringModule.ValTollerante_EsaDecSeparatori(KernelIdBox.Text) Then
+            If CalneZa.StringModule.ValTollerante_EsaDecSeparatori(DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0)("KernelID")) = CalneZa.StringModule.ValTollerante_EsaDecSeparatori(KernelIdBox.Text) Then
                 KernelIdBox.ForeColor = Color.Black
             Else
                 KernelIdBox.ForeColor = Color.Blue
@@ -382,7 +382,7 @@ Partial Friend Class frmDeviceEditor
     End Sub
 
     Public Sub KernelIdBox_Save()
-        Dim _tempDoubleOriginal As Double = CalneZa.StringModule.ValTollerante_EsaDecSeparatori(ChannelGlobalDS.Tables("PrgProgrammerHeader").Rows(0)("KernelID"))
+        Dim _tempDoubleOriginal As Double = CalneZa.StringModule.ValTollerante_EsaDecSeparatori(DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0)("KernelID"))
         Dim _tempDoubleText As Double = CalneZa.StringModule.ValTollerante_EsaDecSeparatori(KernelIdBox.Text)
         Dim QuantiSonoLeEtichettechecON As Boolean
         ' Nothing is written when the parsed numbers are equal, or when a red back colour is set
@@ -391,7 +391,7 @@ Partial Friend Class frmDeviceEditor
             If KernelIdBox.BackColor = Color.Red Then
 
             Else
-                ChannelGlobalDS.Tables("PrgProgrammerHeader").Rows(0)("KernelID") = CalneZa.StringModule.ValTollerante_EsaDecSeparatori(KernelIdBox.Text)
+                DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0)("KernelID") = CalneZa.StringModule.ValTollerante_EsaDecSeparatori(KernelIdBox.Text)
 
                 ReOrderTheTables(CurrentSpecificSourceTabCanIndex, QuantiSonoLeEtichettechecON)
                 ValidazioneAutomatica()

@@ -21,7 +21,7 @@ Partial Friend Class frmDeviceEditor
         ' Handlers act only while LockEvents is True. Otherwise they return at once.
         If LockEvents = False Then Exit Sub
 
-        If ValTollerante_EsaDecSeparatori(CStr(PrgProgrammingDataset.Tables("PrgProgrammerHeader").Rows(0).Item("PhysicalLayer"))) <> ValTollerante_EsaDecSeparatori((Me.ProtocolTypeBox.Text)) Then
+        If ValTollerante_EsaDecSeparatori(CStr(DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("PhysicalLayer"))) <> ValTollerante_EsaDecSeparatori((Me.ProtocolTypeBox.Text)) Then
             Me.ProtocolTypeBox.ForeColor = Color.Blue
         Else
             Me.ProtocolTypeBox.ForeColor = Color.Black
@@ -49,11 +49,11 @@ Partial Friend Class frmDeviceEditor
     End Sub
     Sub ProtocolTypeBox_LostFocus()
         Dim LockEventsLocal As Boolean
-        If ValTollerante_EsaDecSeparatori(CStr(PrgProgrammingDataset.Tables("PrgProgrammerHeader").Rows(0).Item("PhysicalLayer"))) <> ValTollerante_EsaDecSeparatori((Me.ProtocolTypeBox.Text)) Then
+        If ValTollerante_EsaDecSeparatori(CStr(DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("PhysicalLayer"))) <> ValTollerante_EsaDecSeparatori((Me.ProtocolTypeBox.Text)) Then
             ' The back colour set in TextChanged is the only validity flag here. A red box is
             ' never written to the dataset.
             If ProtocolTypeBox.BackColor = Color.White Then
-                PrgProgrammingDataset.Tables("PrgProgrammerHeader").Rows(0).Item("PhysicalLayer") = ValTollerante_EsaDecSeparatori((Me.ProtocolTypeBox.Text))
+                DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("PhysicalLayer") = ValTollerante_EsaDecSeparatori((Me.ProtocolTypeBox.Text))
                 HKB(PrgProgrammerProject.ActualXmlEcu, LockEventsLocal)
                 MainKernelForm.UpdateXmlEcuFromDb()
             End If
@@ -67,7 +67,7 @@ Partial Friend Class frmDeviceEditor
     Private Sub FrameDelayBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles FrameDelayBox.TextChanged
         If LockEvents = False Then Exit Sub
 
-        If ValTollerante_EsaDecSeparatori(CStr(PrgProgrammingDataset.Tables("PrgProgrammerHeader").Rows(0).Item("FrameDelay"))) <> ValTollerante_EsaDecSeparatori((Me.FrameDelayBox.Text)) Then
+        If ValTollerante_EsaDecSeparatori(CStr(DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("FrameDelay"))) <> ValTollerante_EsaDecSeparatori((Me.FrameDelayBox.Text)) Then
             Me.FrameDelayBox.ForeColor = Color.Blue
         Else
             Me.FrameDelayBox.ForeColor = Color.Black
@@ -94,9 +94,9 @@ Partial Friend Class frmDeviceEditor
     End Sub
     Sub FrameDelayBox_LostFocus()
         Dim LockEventsLocal As Boolean
-        If ValTollerante_EsaDecSeparatori(CStr(PrgProgrammingDataset.Tables("PrgProgrammerHeader").Rows(0).Item("FrameDelay"))) <> ValTollerante_EsaDecSeparatori((Me.FrameDelayBox.Text)) Then
+        If ValTollerante_EsaDecSeparatori(CStr(DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("FrameDelay"))) <> ValTollerante_EsaDecSeparatori((Me.FrameDelayBox.Text)) Then
             If FrameDelayBox.BackColor = Color.White Then
-                PrgProgrammingDataset.Tables("PrgProgrammerHeader").Rows(0).Item("FrameDelay") = ValTollerante_EsaDecSeparatori((Me.FrameDelayBox.Text))
+                DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("FrameDelay") = ValTollerante_EsaDecSeparatori((Me.FrameDelayBox.Text))
                 HKB(PrgProgrammerProject.ActualXmlEcu, LockEventsLocal)
                 MainKernelForm.UpdateXmlEcuFromDb()
             End If
@@ -108,7 +108,7 @@ Partial Friend Class frmDeviceEditor
     Private Sub EcuInfoBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles EcuInfoBox.TextChanged
         If LockEvents = False Then Exit Sub
 
-        If CStr(PrgProgrammingDataset.Tables("PrgProgrammerHeader").Rows(0).Item("EcuInfo")) <> EcuInfoBox.Text Then
+        If CStr(DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("EcuInfo")) <> EcuInfoBox.Text Then
             EcuInfoBox.ForeColor = Color.Blue
         Else
             EcuInfoBox.ForeColor = Color.Black
@@ -134,9 +134,9 @@ Partial Friend Class frmDeviceEditor
         If e.KeyCode = Keys.Enter Then EcuInfoBox_LostFocus()
     End Sub
     Sub EcuInfoBox_LostFocus()
-        If CStr(PrgProgrammingDataset.Tables("PrgProgrammerHeader").Rows(0).Item("EcuInfo")) <> Me.EcuInfoBox.Text Then
+        If CStr(DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("EcuInfo")) <> Me.EcuInfoBox.Text Then
             If EcuInfoBox.BackColor = Color.White Then
-                PrgProgrammingDataset.Tables("PrgProgrammerHeader").Rows(0).Item("EcuInfo") = Me.EcuInfoBox.Text
+                DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("EcuInfo") = Me.EcuInfoBox.Text
                 ' EcuInfo is also written straight into XmlEcu, while the other two fields reach
                 ' it through HKB.
                 PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).EcuInfo = Me.EcuInfoBox.Text
@@ -161,9 +161,9 @@ Partial Friend Class frmDeviceEditor
         ' The same button removes the header when NewKernel is True and adds one otherwise. Both
         ' paths ask first and do nothing unless the answer is Yes.
         If PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).NewKernel = True Then
-            If PrgProgrammingDataset.Tables.Contains("PrgProgrammerHeader") Then
+            If DeviceDataSet.Tables.Contains("PrgProgrammerHeader") Then
                 If GenericMessageDialog(HeaderDialogText, HeaderDialogTitle, ApplicationContainer, vbYesNo Or vbDefaultButton2, 7, Nothing) = vbYes Then
-                    PrgProgrammingDataset.Tables.Remove("PrgProgrammerHeader")
+                    DeviceDataSet.Tables.Remove("PrgProgrammerHeader")
                     HKB(PrgProgrammerProject.ActualXmlEcu, LockEventsLocal)
                     RefreshKernelForm()
 
@@ -173,7 +173,7 @@ Partial Friend Class frmDeviceEditor
                 End If
             End If
         Else
-            If Not PrgProgrammingDataset.Tables.Contains("PrgProgrammerHeader") Then
+            If Not DeviceDataSet.Tables.Contains("PrgProgrammerHeader") Then
                 If GenericMessageDialog(HeaderDialogText, HeaderDialogTitle, ApplicationContainer, vbYesNo Or vbDefaultButton2, 6, Nothing) = vbYes Then
                     Dim Table As New DataTable("PrgProgrammerHeader")
                     Dim ColumnName As DataColumn
@@ -194,11 +194,11 @@ Partial Friend Class frmDeviceEditor
                     Table.Rows.Add()
 
                     Dim EcuInfoString As String = ""
-                    If PrgProgrammingDataset.Tables.Contains("MemoryMap") Then
-                        If PrgProgrammingDataset.Tables("MemoryMap").Columns.Contains("EcuInfo") = True Then
+                    If DeviceDataSet.Tables.Contains("MemoryMap") Then
+                        If DeviceDataSet.Tables("MemoryMap").Columns.Contains("EcuInfo") = True Then
                             ' The first non-empty EcuInfo in MemoryMap wins. If there is none, the
                             ' description stays empty.
-                            For Each CurrentRow As DataRow In PrgProgrammingDataset.Tables("MemoryMap").Rows
+                            For Each CurrentRow As DataRow In DeviceDataSet.Tables("MemoryMap").Rows
                                 Dim CurrentEcuInfo As String = StringaNonNull(CurrentRow, "EcuInfo")
                                 If CurrentEcuInfo <> "" Then
                                     EcuInfoString = CurrentEcuInfo
@@ -211,11 +211,11 @@ Partial Friend Class frmDeviceEditor
 
                     ' KernelID is the header line's value minus 80. If ValEsa yields 81, KernelID
                     ' becomes 1. Results outside 1..255 leave the column at its default of 0.
-                    Dim KernelIdLocal As Integer = CInt(ValEsa(MainKernelForm.SkipLine(PrgProgrammingDataset, MainKernelForm.HeaderLinePosition.KernelIdPosition)) - 80)
+                    Dim KernelIdLocal As Integer = CInt(ValEsa(MainKernelForm.SkipLine(DeviceDataSet, MainKernelForm.HeaderLinePosition.KernelIdPosition)) - 80)
                     If KernelIdLocal > 0 And KernelIdLocal < 256 Then Table.Rows(0).Item("KernelID") = KernelIdLocal
                     ' The table is added only after its row is filled, so nothing sees it
                     ' half-built.
-                    PrgProgrammingDataset.Tables.Add(Table)
+                    DeviceDataSet.Tables.Add(Table)
                     HKB(PrgProgrammerProject.ActualXmlEcu, LockEventsLocal)
                     RefreshKernelForm()
 
@@ -278,7 +278,7 @@ Partial Friend Class frmDeviceEditor
         Dim Completo As Boolean
 
 
-        Select Case LineSelector.GetLine_App(PrgProgrammingDataset)
+        Select Case LineSelector.GetLine_App(DeviceDataSet)
 
             Case "CAN", "ETHERNET"
 

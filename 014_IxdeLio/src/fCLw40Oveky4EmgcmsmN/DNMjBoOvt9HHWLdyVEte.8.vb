@@ -15,7 +15,7 @@ Namespace fCLw40Oveky4EmgcmsmN
         ''' <summary>Card field contents management</summary>
         Public Sub ControlloEstremi_Kernel(Optional ByVal e As Boolean = True)
             Dim m As Integer
-            Select Case Card.GetLine_Kernel(ds5)
+            Select Case Card.GetLine_Kernel(DeviceDataSet)
                 Case "CAN", "ETHERNET"
                     ' Blue text means the edited value differs from the stored card field. Both
                     ' sides are parsed first, so a difference only in hex, decimal or separator
@@ -243,15 +243,15 @@ Namespace fCLw40Oveky4EmgcmsmN
             If DBEditEnabled Then
                 ' Data without this column gets it added on demand, and the database is marked as
                 ' changed.
-                If ds5.Tables("ELFData").Columns.Contains("ExcludedPrefixes") = False Then
-                    ds5.Tables("ELFData").Columns.Add(AggiungiCampo("ExcludedPrefixes", 10, Nothing))
+                If DeviceDataSet.Tables("ELFData").Columns.Contains("ExcludedPrefixes") = False Then
+                    DeviceDataSet.Tables("ELFData").Columns.Add(AggiungiCampo("ExcludedPrefixes", 10, Nothing))
                     SetHasDBChangedForEnabledApply(True)
                     ABLTables()
                 End If
                 ' The row is written only when the value differs, so unchanged text does not
                 ' trigger ABLTables.
-                If Not CStr(ds5.Tables("ELFData").Rows(0).Item("ExcludedPrefixes")) = ExcludedPrefixes.Text Then
-                    ds5.Tables("ELFData").Rows(0).Item("ExcludedPrefixes") = ExcludedPrefixes.Text
+                If Not CStr(DeviceDataSet.Tables("ELFData").Rows(0).Item("ExcludedPrefixes")) = ExcludedPrefixes.Text Then
+                    DeviceDataSet.Tables("ELFData").Rows(0).Item("ExcludedPrefixes") = ExcludedPrefixes.Text
                     ABLTables()
                 End If
             End If
@@ -268,13 +268,13 @@ Namespace fCLw40Oveky4EmgcmsmN
         ''' <summary>Verify the validity of the textbox information 'IncludedAddressRanges'</summary>
         Public Sub AddressRangeCheck()
             If DBEditEnabled Then
-                If ds5.Tables("ELFData").Columns.Contains("IncludedAddressRanges") = False Then
-                    ds5.Tables("ELFData").Columns.Add(AggiungiCampo("IncludedAddressRanges", 10, Nothing))
+                If DeviceDataSet.Tables("ELFData").Columns.Contains("IncludedAddressRanges") = False Then
+                    DeviceDataSet.Tables("ELFData").Columns.Add(AggiungiCampo("IncludedAddressRanges", 10, Nothing))
                     SetHasDBChangedForEnabledApply(True)
                     ABLTables()
                 End If
-                If Not CStr(ds5.Tables("ELFData").Rows(0).Item("IncludedAddressRanges")) = IncludedAddressRanges.Text Then
-                    ds5.Tables("ELFData").Rows(0).Item("IncludedAddressRanges") = IncludedAddressRanges.Text
+                If Not CStr(DeviceDataSet.Tables("ELFData").Rows(0).Item("IncludedAddressRanges")) = IncludedAddressRanges.Text Then
+                    DeviceDataSet.Tables("ELFData").Rows(0).Item("IncludedAddressRanges") = IncludedAddressRanges.Text
                     ABLTables()
                 End If
             End If
@@ -294,13 +294,13 @@ Namespace fCLw40Oveky4EmgcmsmN
 
         Private Sub useIncludedAddresses_CheckedChanged(ByVal e As Object, ByVal m As EventArgs) Handles useIncludedAddresses.CheckedChanged
             If DBEditEnabled Then
-                If ds5.Tables("ELFData").Columns.Contains("UseIncludedAddressRanges") = False Then
-                    ds5.Tables("ELFData").Columns.Add(AggiungiCampo("UseIncludedAddressRanges", 1, Nothing))
+                If DeviceDataSet.Tables("ELFData").Columns.Contains("UseIncludedAddressRanges") = False Then
+                    DeviceDataSet.Tables("ELFData").Columns.Add(AggiungiCampo("UseIncludedAddressRanges", 1, Nothing))
                     SetHasDBChangedForEnabledApply(True)
                     ABLTables()
                 End If
-                If Not CBool(ds5.Tables("ELFData").Rows(0).Item("UseIncludedAddressRanges")) = useIncludedAddresses.Checked Then
-                    ds5.Tables("ELFData").Rows(0).Item("UseIncludedAddressRanges") = useIncludedAddresses.Checked
+                If Not CBool(DeviceDataSet.Tables("ELFData").Rows(0).Item("UseIncludedAddressRanges")) = useIncludedAddresses.Checked Then
+                    DeviceDataSet.Tables("ELFData").Rows(0).Item("UseIncludedAddressRanges") = useIncludedAddresses.Checked
                     ABLTables()
                 End If
             End If
@@ -328,7 +328,7 @@ Namespace fCLw40Oveky4EmgcmsmN
                     ' the table, so the grid order must match the CAN_Id_List row order.
                     Dim y As Integer = IDGrid.SelectedRows(0).Index
 
-                    ds5.Tables("CAN_Id_List").Rows.RemoveAt(y)
+                    DeviceDataSet.Tables("CAN_Id_List").Rows.RemoveAt(y)
                     SetHasDBChangedForEnabledApply(True)
                     ' The grid is rebuilt from the table so that its indexes match the table rows
                     ' again after the removal.
@@ -336,7 +336,7 @@ Namespace fCLw40Oveky4EmgcmsmN
 
                     Dim i1 As Integer
                     Dim i2 As Integer
-                    For Each row As DataRow In ds5.Tables("CAN_Id_List").Rows
+                    For Each row As DataRow In DeviceDataSet.Tables("CAN_Id_List").Rows
                         ' "/" is floating division and the assignment to Integer rounds half to
                         ' even. For example, 0x640 (1600) gives 200 (0xC8), and 1604 gives 200.5,
                         ' which becomes 200.

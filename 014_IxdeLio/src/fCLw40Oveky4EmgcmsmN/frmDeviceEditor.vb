@@ -100,16 +100,16 @@ Partial Friend Class frmDeviceEditor
         '*****DEVICE EDITOR****'
         '****CONTROLLO NOME DEVICE*****'
 
-        If DeviceDataSet.DataSetName <> DeviceDbManager.GetDevice_BaseNameFromDeviceDatabaseIndex(IndexDevice) Then
+        If DeviceDataSet.DataSetName <> DeviceDbManager.GetDevice_BaseNameFromDeviceDatabaseIndex(extern_shared_IndiceDevice) Then
             ' Message 38 receives the stored name first and the database name second. The stored
             ' name is then overwritten, and the change is flagged so it is saved.
             Dim ss(1) As String
             ss(0) = DeviceDataSet.DataSetName
-            ss(1) = DeviceDbManager.GetDevice_BaseNameFromDeviceDatabaseIndex(IndexDevice)
+            ss(1) = DeviceDbManager.GetDevice_BaseNameFromDeviceDatabaseIndex(extern_shared_IndiceDevice)
 
             Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 38, ss)
             ' The name from the database index always wins over the name stored in the file.
-            DeviceDataSet.DataSetName = DeviceDbManager.GetDevice_BaseNameFromDeviceDatabaseIndex(IndexDevice)
+            DeviceDataSet.DataSetName = DeviceDbManager.GetDevice_BaseNameFromDeviceDatabaseIndex(extern_shared_IndiceDevice)
             AziendaDeviceModified(True)
             FixedInternalNameModified = True
             DataModification &= vbNewLine & "fixed internal name"

@@ -1,0 +1,127 @@
+' The editor window's and panels' state flags, which their pieces test and set but none declares (each False at start).
+
+Namespace IxdeLio
+Partial Class ArrayContainerControl
+    Private POD_TypeModification As Boolean
+End Class
+End Namespace
+
+Namespace IxdeLio
+Partial Class BpControl
+    Private Carico_navigator_In_corso As Boolean
+    Private IsTheApplicationConnectedToAnSQLdatabase As Boolean
+    Private StopBuildingForm As Boolean
+End Class
+End Namespace
+
+Namespace IxdeLio
+Partial Class ChannelsControl
+    Private AUTOMATICVALIDATIONENABLED As Boolean
+    Private Modifica_Bloccata As Boolean
+    Private bindingEnabled As Boolean
+End Class
+End Namespace
+
+Namespace IxdeLio
+Partial Class DataLoggerControl
+    Private i_exit As Boolean
+End Class
+End Namespace
+
+Namespace IxdeLio
+Partial Class FrmSpecialFunctions
+    Private ModificheSuFileOPF As Boolean
+End Class
+End Namespace
+
+Namespace IxdeLio
+Partial Class GroupsControl
+    Private DeviceEditorReadyToWork As Boolean
+End Class
+End Namespace
+
+Namespace IxdeLio
+Partial Class IncrementsControl
+    Private Bloccodone_eventi As Boolean
+    Private FreezeFormeChannels As Boolean
+    Private PermetteModificare As Boolean
+End Class
+End Namespace
+
+Namespace IxdeLio
+Partial Class InterfaceControl
+    Private Form_inuse As Boolean
+End Class
+End Namespace
+
+Namespace IxdeLio
+Partial Class MemoryDownloadControl
+    Private AllowUserInteraction As Boolean
+End Class
+End Namespace
+
+Namespace IxdeLio
+Partial Class Memory_Control
+    Private AbilitazioniInFunzioneDiExpertMode As Boolean
+    Private DuranteInizializzazione As Boolean
+    Private MMReadyToWork As Boolean
+    Private TxRx_Mode As Boolean
+    Private blnFinestraMostrata As Boolean
+    Private myLockGrid As Boolean
+End Class
+End Namespace
+
+Namespace IxdeLio
+Partial Class ScalingsControl
+    Private IsProjectOpen As Boolean
+    Private saveContinuous As Boolean
+End Class
+End Namespace
+
+Namespace IxdeLio
+Partial Class TypesControl
+    Private GestioneEventiAttiva As Boolean
+    Private SupressAggiornaHeaderBidirectionalEvent As Boolean
+    Private UserEnabled As Boolean
+    Private VisibilitaVersioneAvanzata As Boolean
+    Private VisibilitaVersioneProfessionale As Boolean
+End Class
+End Namespace
+
+Namespace IxdeLio
+Partial Class Values_Control
+    Private OnlyELFSections As Boolean
+End Class
+End Namespace
+
+Namespace IxdeLio
+Partial Class VirtualChannelsControl
+    Private ApertaQualcheFinestra As Boolean
+    Private OPERAZIONE_IN_CORSO As Boolean
+    Private PERMETTI_CARICA_TABELLE_ As Boolean
+    Private VABUONOQUESTO As Boolean
+End Class
+End Namespace
+
+Namespace fCLw40Oveky4EmgcmsmN
+Partial Class DistribuzioneCanId
+    Private form_already_loaded As Boolean
+End Class
+End Namespace
+
+Namespace fCLw40Oveky4EmgcmsmN
+Partial Class frmDeviceEditor
+    Private CTSP_Running As Boolean
+    Private CheckStart As Boolean
+    Private ControlloDatiTabPageELF As Boolean
+    Private DBEditEnabled As Boolean
+    Private EnableAutomaticValidation As Boolean
+    Private EventiAbilitati As Boolean
+    Private ExpertModeActive As Boolean
+    Private FeatureAddNewItem As Boolean
+    Private FixedInternalNameModified As Boolean
+    Private IsElfOriented As Boolean
+    Private LockEvents As Boolean
+    Private UseElf As Boolean
+End Class
+End Namespace
