@@ -286,7 +286,7 @@ namespace ValnoTix
             this.eventsEnabled = true;
         }
 
-        public void ChangeGroup(int groupIndex, object textObject, object visibleObject, object enabledObject = null)
+        public void ChangeGroup(int groupIndex, object textObject = null, object visibleObject = null, object enabledObject = null)
         {
             int indexOfHeaderRow = this.groups[groupIndex].PropertyControlAssignedIndex;
 
@@ -470,7 +470,7 @@ namespace ValnoTix
             return null;
         }
 
-        public void ChangeItem(int itemEnumIndex, object ctrl, object value, object values, object enabled = null, object logicallyvisible = null, object forecolor = null, object backcolor = null, double minimum = double.NaN, double maximum = double.NaN, object tooltip = null)
+        public void ChangeItem(int itemEnumIndex, object ctrl = null, object value = null, object values = null, object enabled = null, object logicallyvisible = null, object forecolor = null, object backcolor = null, double minimum = double.NaN, double maximum = double.NaN, object tooltip = null)
         {
             if (this.groups == null) { return; }
 

@@ -103,8 +103,8 @@ namespace ValnoTix
       /// defaults to -1. Any comparison with NaN is false, so checks against an absent limit never
       /// match.
       /// </summary>
-      public propertyItem(string name, string description, PROPERTYCONTROL_ITEMTYPE pcit, Control customControl, object value, object values,
-        bool enabled, bool visible, Color foregroundColor, Color backgroundColor, int customHeight = -1, double minimum = Double.NaN,
+      public propertyItem(string name, string description, PROPERTYCONTROL_ITEMTYPE pcit, Control customControl, object value = null, object values = null,
+        bool enabled = true, bool visible = true, Color foregroundColor = default(Color), Color backgroundColor = default(Color), int customHeight = -1, double minimum = Double.NaN,
         double maximum = Double.NaN, string tooltip = "", bool isInError = false)
       {
         this.name = name;

@@ -19,7 +19,7 @@ Partial Public Class ChannelsControl
             Exit Sub
         End If
 
-        If frmDeviceEditor.ChannelsControlObject.CHANNELS_ALL.SelectedCells.Count = 0 Then
+        If GetChannelsControl().CHANNELS_ALL.SelectedCells.Count = 0 Then
             Exit Sub
         End If
         Dim fp As Integer
@@ -29,17 +29,17 @@ Partial Public Class ChannelsControl
         ' Several cells of one row can be selected, so each row index is kept once. The TabAdr of
         ' each selected row is collected so those channels are removed from the list of possible
         ' sources.
-        For k As Integer = 0 To frmDeviceEditor.ChannelsControlObject.CHANNELS_ALL.SelectedCells.Count - 1
+        For k As Integer = 0 To GetChannelsControl().CHANNELS_ALL.SelectedCells.Count - 1
             Dim ir As Integer
             Dim Addr As Integer
 
             ' Grid row indices are later used directly as indices into the DBDati Channels rows,
             ' so grid order and table order must match.
-            If Not RigheSelezionate.Contains(frmDeviceEditor.ChannelsControlObject.CHANNELS_ALL.SelectedCells(k).RowIndex) Then
-                ir = frmDeviceEditor.ChannelsControlObject.CHANNELS_ALL.SelectedCells(k).RowIndex
+            If Not RigheSelezionate.Contains(GetChannelsControl().CHANNELS_ALL.SelectedCells(k).RowIndex) Then
+                ir = GetChannelsControl().CHANNELS_ALL.SelectedCells(k).RowIndex
                 RigheSelezionate.Add(ir)
 
-                Addr = frmDeviceEditor.ChannelsControlObject.CHANNELS_ALL.Rows(ir).Cells("TabAdr").Value
+                Addr = GetChannelsControl().CHANNELS_ALL.Rows(ir).Cells("TabAdr").Value
                 RigheRimosse.Add(Addr)
             End If
         Next
@@ -397,8 +397,8 @@ Partial Public Class ChannelsControl
     ''' </summary>
     Private Sub AggiornaFormatoCanale()
 
-        If IsDBNull(DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Format")) = False Then
-            frmDeviceEditor.ChannelsControlObject.ChannelsBar.ChangeItem(33, Nothing, CStr(DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Format")), Nothing, True, True, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+        If IsDBNull(DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0)("Format")) = False Then
+            GetChannelsControl().ChannelsBar.ChangeItem(33, Nothing, CStr(DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0)("Format")), Nothing, True, True, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
         End If
 
     End Sub
@@ -409,37 +409,37 @@ Partial Public Class ChannelsControl
     ''' </summary>
     Private Sub AggiornaLimitiCanale()
 
-        If IsDBNull(DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("MinGraph")) = False Then
+        If IsDBNull(DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0)("MinGraph")) = False Then
 
         Else
-            DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("MinGraph") = 0
+            DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0)("MinGraph") = 0
 
         End If
-        frmDeviceEditor.ChannelsControlObject.ChannelsBar.ChangeItem(22, Nothing, CStr(DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("MinGraph")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+        GetChannelsControl().ChannelsBar.ChangeItem(22, Nothing, CStr(DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0)("MinGraph")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
 
-        If IsDBNull(DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("MaxGraph")) = False Then
+        If IsDBNull(DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0)("MaxGraph")) = False Then
 
         Else
-            DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("MaxGraph") = 0
+            DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0)("MaxGraph") = 0
 
         End If
-        frmDeviceEditor.ChannelsControlObject.ChannelsBar.ChangeItem(25, Nothing, CStr(DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("MaxGraph")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+        GetChannelsControl().ChannelsBar.ChangeItem(25, Nothing, CStr(DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0)("MaxGraph")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
 
-        If IsDBNull(DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Min")) = False Then
+        If IsDBNull(DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0)("Min")) = False Then
 
         Else
-            DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Min") = 0
+            DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0)("Min") = 0
 
         End If
-        frmDeviceEditor.ChannelsControlObject.ChannelsBar.ChangeItem(21, Nothing, CStr(DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Min")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+        GetChannelsControl().ChannelsBar.ChangeItem(21, Nothing, CStr(DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0)("Min")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
 
-        If IsDBNull(DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Max")) = False Then
+        If IsDBNull(DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0)("Max")) = False Then
 
         Else
-            DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Max") = 0
+            DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0)("Max") = 0
 
         End If
-        frmDeviceEditor.ChannelsControlObject.ChannelsBar.ChangeItem(26, Nothing, CStr(DeviceDataSet.Tables("Channels").Rows(frmDeviceEditor.ChannelsControlObject.IndiceRecordCanaleCorrenteBase0)("Max")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+        GetChannelsControl().ChannelsBar.ChangeItem(26, Nothing, CStr(DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0)("Max")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
 
     End Sub
 

@@ -179,10 +179,10 @@ Partial Public Class ScalingsControl
     ''' <summary>Sets the scaling type radio buttons according to the current scaling's <c>Type</c> cell.</summary>
     Public Sub AssegnaTipoScalatura()
         If IsProjectOpen Then
-            If GetDeviceEditor().ScalingsNavigator.BindingSource.List.Count > 0 Then
+            If GetScalingsControl().ScalingsNavigator.BindingSource.List.Count > 0 Then
                 ' This reads the device editor's navigator by position. The Count check above is
                 ' what keeps the index valid.
-                Dim row As DataRow = CType(GetDeviceEditor().ScalingsNavigator.BindingSource.List(GetDeviceEditor().ScalingsNavigator.BindingSource.Position), DataRowView).Row
+                Dim row As DataRow = CType(GetScalingsControl().ScalingsNavigator.BindingSource.List(GetScalingsControl().ScalingsNavigator.BindingSource.Position), DataRowView).Row
                 ' Type 2 selects the second radio button. Type 1 and any unrecognised value fall
                 ' back to the first.
                 Select Case CInt(row("Type"))
@@ -289,7 +289,7 @@ Partial Public Class ScalingsControl
             OpenProjectData.ProjectData.Tables(tableName).Rows.Add(_FormScalingEditor.selectedRow)
             ' The new row was appended last, so Count - 1 selects it when the binding source lists
             ' rows in table order.
-            GetDeviceEditor().ScalingsNavigator.BindingSource.Position = OpenProjectData.ProjectData.Tables(tableName).Rows.Count - 1
+            GetScalingsControl().ScalingsNavigator.BindingSource.Position = OpenProjectData.ProjectData.Tables(tableName).Rows.Count - 1
             AggiornaDatiScaling()
             LoadScalingsSelectors(True)
             AggiornaEditor()
@@ -352,15 +352,15 @@ Partial Public Class ScalingsControl
     End Sub
     Private Sub AbilitaPulsantiScaling()
         If GetDeviceEditor() IsNot Nothing Then
-            If GetDeviceEditor().ScalingsNavigator IsNot Nothing Then
-                If GetDeviceEditor().ScalingsNavigator.BindingSource IsNot Nothing Then
+            If GetScalingsControl().ScalingsNavigator IsNot Nothing Then
+                If GetScalingsControl().ScalingsNavigator.BindingSource IsNot Nothing Then
                     ' Delete, delete-unused, edit and rename are enabled only while at least one
                     ' scaling exists. With none, the gain and offset boxes are cleared.
-                    Scalings_Navigator_Elimina.Enabled = (GetDeviceEditor().ScalingsNavigator.BindingSource.Count > 0)
-                    Scalings_Navigator_EliminaInutilizzati.Enabled = (GetDeviceEditor().ScalingsNavigator.BindingSource.Count > 0)
-                    Button_Edit_Scaling.Enabled = (GetDeviceEditor().ScalingsNavigator.BindingSource.Count > 0)
-                    BUTTON_CHANGESCALINGNAME.Enabled = (GetDeviceEditor().ScalingsNavigator.BindingSource.Count > 0)
-                    If GetDeviceEditor().ScalingsNavigator.BindingSource.Count = 0 Then
+                    Scalings_Navigator_Elimina.Enabled = (GetScalingsControl().ScalingsNavigator.BindingSource.Count > 0)
+                    Scalings_Navigator_EliminaInutilizzati.Enabled = (GetScalingsControl().ScalingsNavigator.BindingSource.Count > 0)
+                    Button_Edit_Scaling.Enabled = (GetScalingsControl().ScalingsNavigator.BindingSource.Count > 0)
+                    BUTTON_CHANGESCALINGNAME.Enabled = (GetScalingsControl().ScalingsNavigator.BindingSource.Count > 0)
+                    If GetScalingsControl().ScalingsNavigator.BindingSource.Count = 0 Then
                         SCALING_G1.Text = ""
                         SCALING_G2.Text = ""
                         SCALING_O1.Text = ""

@@ -31,13 +31,13 @@ Partial Public Class ScalingsControl
                         ' The main tab is switched before the navigator position is set, so the
                         ' target list is on screen when its row changes.
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageChannels")
-                        For I As Integer = 0 To CommonModule.GetChannelsListControl().ChannelsNavigator.BindingSource.Count - 1
-                            Dim RowLetta As DataRow = DirectCast(CommonModule.GetChannelsListControl().ChannelsNavigator.BindingSource.List(I), DataRowView).Row
+                        For I As Integer = 0 To GetChannelsControl().ChannelsNavigator.BindingSource.Count - 1
+                            Dim RowLetta As DataRow = DirectCast(GetChannelsControl().ChannelsNavigator.BindingSource.List(I), DataRowView).Row
                             ' Channels are matched on TabAdr, calibration objects on OffsetByte.
                             ' Only the first match is selected, and the position stays unchanged
                             ' when nothing matches.
                             If CInt(RowLetta("TabAdr")) = OffsetOggetto Then
-                                CommonModule.GetChannelsListControl().ChannelsNavigator.BindingSource.Position = I
+                                GetChannelsControl().ChannelsNavigator.BindingSource.Position = I
                                 Exit For
                             End If
                         Next
@@ -47,10 +47,10 @@ Partial Public Class ScalingsControl
                     Case "CalibrationValues"
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationValues")
-                        For I As Integer = 0 To CommonModule.GetCalibrationValuesControl().Values_Navigator.BindingSource.Count - 1
-                            Dim RowLetta As DataRow = DirectCast(CommonModule.GetCalibrationValuesControl().Values_Navigator.BindingSource.List(I), DataRowView).Row
+                        For I As Integer = 0 To GetCalibrationValuesControl().Values_Navigator.BindingSource.Count - 1
+                            Dim RowLetta As DataRow = DirectCast(GetCalibrationValuesControl().Values_Navigator.BindingSource.List(I), DataRowView).Row
                             If CInt(RowLetta("OffsetByte")) = OffsetOggetto Then
-                                CommonModule.GetCalibrationValuesControl().Values_Navigator.BindingSource.Position = I
+                                GetCalibrationValuesControl().Values_Navigator.BindingSource.Position = I
                                 Exit For
                             End If
                         Next
@@ -161,7 +161,7 @@ sender As Object, e As KeyEventArgs
         If involucrateCalScal Then
             hh2 = CInt(CommonModule.ScaleFactor * 144)
             ScalingScenariosLayout.CellBorderStyle = TableLayoutPanelCellBorderStyle.Single
-            CommonModule.GetScalingsControl().Scaling_limits_data_group.Enabled = True
+            GetScalingsControl().Scaling_limits_data_group.Enabled = True
 
         End If
         ' The enumerators row appears only when CheckDev passes and the dataset has an Enumerators
@@ -170,7 +170,7 @@ sender As Object, e As KeyEventArgs
             If involucrateEnumerators Then
                 hh3 = CInt(CommonModule.ScaleFactor * 130)
                 ScalingScenariosLayout.CellBorderStyle = TableLayoutPanelCellBorderStyle.Single
-                CommonModule.GetScalingsControl().Scaling_enumerators_data_group.Enabled = True
+                GetScalingsControl().Scaling_enumerators_data_group.Enabled = True
             End If
         End If
         ScalingScenariosLayout.ColumnStyles(0).Width = 20
@@ -190,15 +190,15 @@ sender As Object, e As KeyEventArgs
         If Not CommonModule.GestioneLimiti Then
             Exit Sub
         End If
-        If CommonModule.GetScalingsControl().ScalingsNavigator.BindingSource.Current Is Nothing Then
+        If GetScalingsControl().ScalingsNavigator.BindingSource.Current Is Nothing Then
             Exit Sub
         End If
         Dim RowLetta As DataRow
-        RowLetta = DirectCast(CommonModule.GetScalingsControl().ScalingsNavigator.BindingSource.List(CommonModule.GetScalingsControl().ScalingsNavigator.BindingSource.Position), DataRowView).Row
-        CommonModule.GetScalingsControl().LimitTypeList.Items.Clear()
+        RowLetta = DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.List(GetScalingsControl().ScalingsNavigator.BindingSource.Position), DataRowView).Row
+        GetScalingsControl().LimitTypeList.Items.Clear()
         ' The "-" entry at index 0 is the fallback choice when the scaling has no usable limit
         ' type.
-        CommonModule.GetScalingsControl().LimitTypeList.Items.Add("-")
+        GetScalingsControl().LimitTypeList.Items.Add("-")
         Dim I As Integer
         If DeviceDataSet.Tables.Contains("CalibrationLimits") Then
             Dim rowsLIMITS() As DataRow
@@ -210,55 +210,55 @@ sender As Object, e As KeyEventArgs
                 If CStr(rowsLIMITS(IL)("CalibrationTypeID")) = CommonModule.CurrentCalibrationTypeID Then
                     ' Str puts a leading space before a non-negative number, so Trim is needed to
                     ' build column names such as "DescL3" from the language index.
-                    CommonModule.GetScalingsControl().LimitTypeList.Items.Add(Trim(CStr(rowsLIMITS(IL)("Type"))) & " -> " & CStr(rowsLIMITS(IL)("DescL" & Trim(Str(Variabili.IndexLingua)))))
+                    GetScalingsControl().LimitTypeList.Items.Add(Trim(CStr(rowsLIMITS(IL)("Type"))) & " -> " & CStr(rowsLIMITS(IL)("DescL" & Trim(Str(Variabili.IndexLingua)))))
                 End If
             Next
         End If
 
         ' The limit-based scaling type can be chosen only when at least one real limit type
         ' follows the "-" entry.
-        CommonModule.GetScalingsControl().SCALINGTYPE_2.Enabled = (CommonModule.GetScalingsControl().LimitTypeList.Items.Count > 1)
+        GetScalingsControl().SCALINGTYPE_2.Enabled = (GetScalingsControl().LimitTypeList.Items.Count > 1)
 
         Dim LimitType As Integer
         ' A LimitType of 0 or less selects nothing here, so the check below falls back to "-".
         If CInt(Val(RowLetta("LimitType"))) > 0 Then
             LimitType = CInt(Val(RowLetta("LimitType")))
-            FunLavoro.SelezionaValoreLista(CommonModule.GetScalingsControl().LimitTypeList, LimitType)
+            FunLavoro.SelezionaValoreLista(GetScalingsControl().LimitTypeList, LimitType)
         End If
-        If CommonModule.GetScalingsControl().LimitTypeList.SelectedIndex = -1 Then
-            CommonModule.GetScalingsControl().LimitTypeList.SelectedIndex = 0
+        If GetScalingsControl().LimitTypeList.SelectedIndex = -1 Then
+            GetScalingsControl().LimitTypeList.SelectedIndex = 0
         End If
         ' Limit modes are a fixed list 0 to 2 with texts from LISTLIMITLINK0..2. Unlike the limit
         ' type, there is no fallback to index 0 if the stored mode is not found.
-        CommonModule.GetScalingsControl().LimitModeList.Items.Clear()
+        GetScalingsControl().LimitModeList.Items.Clear()
         For I = 0 To 2
-            CommonModule.GetScalingsControl().LimitModeList.Items.Add(Trim(CStr(I)) & " -> " & GetLangItem(frmDeviceEditor.Name, "LISTLIMITLINK" & Trim(Str(I)), Nothing))
+            GetScalingsControl().LimitModeList.Items.Add(Trim(CStr(I)) & " -> " & GetLangItem(frmDeviceEditor.Name, "LISTLIMITLINK" & Trim(Str(I)), Nothing))
         Next
         Dim LimitMode As Integer
         LimitMode = CInt(Val(RowLetta("LimitMode")))
-        FunLavoro.SelezionaValoreLista(CommonModule.GetScalingsControl().LimitModeList, LimitMode)
+        FunLavoro.SelezionaValoreLista(GetScalingsControl().LimitModeList, LimitMode)
 
         'BPRANGEList
-        CommonModule.GetScalingsControl().BPRANGEList.Items.Clear()
+        GetScalingsControl().BPRANGEList.Items.Clear()
         ' Same fixed 0 to 2 pattern, with texts from LISTEQSRM0..2 for the range correction mode
         ' of equally spaced breakpoints.
         For I = 0 To 2
-            CommonModule.GetScalingsControl().BPRANGEList.Items.Add(Trim(CStr(I)) & " -> " & GetLangItem(frmDeviceEditor.Name, "LISTEQSRM" & Trim(Str(I)), Nothing))
+            GetScalingsControl().BPRANGEList.Items.Add(Trim(CStr(I)) & " -> " & GetLangItem(frmDeviceEditor.Name, "LISTEQSRM" & Trim(Str(I)), Nothing))
         Next
         Dim BPRANGE As Integer
         BPRANGE = CInt(Val(RowLetta("RangeCorrectionModeForEquiSpacedBP")))
-        FunLavoro.SelezionaValoreLista(CommonModule.GetScalingsControl().BPRANGEList, BPRANGE)
+        FunLavoro.SelezionaValoreLista(GetScalingsControl().BPRANGEList, BPRANGE)
 
     End Sub
 
 
     Private Sub ynL0J761rFT(sender As Object, e As EventArgs) Handles Button_Edit_Scaling.Click
         Dim X As New FrmScalingEdit
-        If CommonModule.GetScalingsControl().ScalingsNavigator.BindingSource.List.Count = 0 Then
+        If GetScalingsControl().ScalingsNavigator.BindingSource.List.Count = 0 Then
             Exit Sub
         End If
 
-        Dim rigaTipo As DataRow = DirectCast(CommonModule.GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row
+        Dim rigaTipo As DataRow = DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row
 
         ' The dialog edits a detached copy made with NewRow and never added to the table, so
         ' closing without confirming leaves the stored scaling untouched.
@@ -281,10 +281,10 @@ sender As Object, e As KeyEventArgs
         If FunLavoro.EditScaling.Confermato Then
             ' Only G1, O1, G2 and O2 are written back on confirm; ID and Type of the stored row
             ' keep their values whatever the dialog did to the copy.
-            DirectCast(CommonModule.GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("G1") = FunLavoro.EditScaling.RigaScala("G1")
-            DirectCast(CommonModule.GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("O1") = FunLavoro.EditScaling.RigaScala("O1")
-            DirectCast(CommonModule.GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("G2") = FunLavoro.EditScaling.RigaScala("G2")
-            DirectCast(CommonModule.GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("O2") = FunLavoro.EditScaling.RigaScala("O2")
+            DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("G1") = FunLavoro.EditScaling.RigaScala("G1")
+            DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("O1") = FunLavoro.EditScaling.RigaScala("O1")
+            DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("G2") = FunLavoro.EditScaling.RigaScala("G2")
+            DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("O2") = FunLavoro.EditScaling.RigaScala("O2")
             ' After a confirmed edit the panel is reloaded, the file is marked modified and the
             ' working data is reinitialised, in that order.
             CaricaDatiScala()

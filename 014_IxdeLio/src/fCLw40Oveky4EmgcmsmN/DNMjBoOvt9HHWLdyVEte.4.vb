@@ -229,22 +229,22 @@ Partial Friend Class frmDeviceEditor
         End If
         'if in the devide are disabled a lot of feaures we can'r create nemonic channels
         If IsELFOriented Then
-            MDIChannels.ChannelsNavigator_AddNewItem.Visible = FeatureAddNewItem
+            GetChannelsControl().ChannelsNavigator_AddNewItem.Visible = FeatureAddNewItem
         End If
-        MDIChannels.ChannelsNavigator_Validazione.Visible = IsELFOriented And FeatureAddNewItem
+        GetChannelsControl().ChannelsNavigator_Validazione.Visible = IsELFOriented And FeatureAddNewItem
 
-        MDIChannels.ChannelsNavigator_TSSizeChecker.Visible = Not IsELFOriented
-        MDIChannels.ChannelsNavigator_AddNewItem.Visible = Not IsELFOriented
-        MDIChannels.ChannelsNavigator_CompleteWithDevice.Visible = IsELFOriented And FeatureAddNewItem
+        GetChannelsControl().ChannelsNavigator_TSSizeChecker.Visible = Not IsELFOriented
+        GetChannelsControl().ChannelsNavigator_AddNewItem.Visible = Not IsELFOriented
+        GetChannelsControl().ChannelsNavigator_CompleteWithDevice.Visible = IsELFOriented And FeatureAddNewItem
         If Not IsELFOriented Then
             ' Items 8 and 1 are shown only in ELF mode and item 2 only in non-ELF mode.
-            MDIChannels.ChannelsBar.ChangeItem(8, Nothing, Nothing, Nothing, Nothing, False, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
-            MDIChannels.ChannelsBar.ChangeItem(2, Nothing, Nothing, Nothing, Nothing, True, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
-            MDIChannels.ChannelsBar.ChangeItem(1, Nothing, Nothing, Nothing, Nothing, False, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+            GetChannelsControl().ChannelsBar.ChangeItem(8, Nothing, Nothing, Nothing, Nothing, False, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+            GetChannelsControl().ChannelsBar.ChangeItem(2, Nothing, Nothing, Nothing, Nothing, True, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+            GetChannelsControl().ChannelsBar.ChangeItem(1, Nothing, Nothing, Nothing, Nothing, False, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
         Else
-            MDIChannels.ChannelsBar.ChangeItem(8, Nothing, Nothing, Nothing, Nothing, True, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
-            MDIChannels.ChannelsBar.ChangeItem(2, Nothing, Nothing, Nothing, Nothing, False, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
-            MDIChannels.ChannelsBar.ChangeItem(1, Nothing, Nothing, Nothing, Nothing, True, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+            GetChannelsControl().ChannelsBar.ChangeItem(8, Nothing, Nothing, Nothing, Nothing, True, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+            GetChannelsControl().ChannelsBar.ChangeItem(2, Nothing, Nothing, Nothing, Nothing, False, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+            GetChannelsControl().ChannelsBar.ChangeItem(1, Nothing, Nothing, Nothing, Nothing, True, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
         End If
     End Sub
 
@@ -270,7 +270,7 @@ Partial Friend Class frmDeviceEditor
     Private Sub FromMainGlobalIndexToChannelsNavigator(sender As Object, e As System.EventArgs)
 
         ' Requires Position < Count, so an out-of-range position never reaches ValorizzaControlli.
-        If MDIChannels.ChannelsNavigator.Enabled And _ChannelExpandableCollection.List.Count >= _ChannelExpandableCollection.Position + 1 Then
+        If GetChannelsControl().ChannelsNavigator.Enabled And _ChannelExpandableCollection.List.Count >= _ChannelExpandableCollection.Position + 1 Then
             ValorizzaControlli(_ChannelExpandableCollection.Position, False)
         End If
     End Sub
