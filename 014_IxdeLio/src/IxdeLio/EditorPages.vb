@@ -1,0 +1,38 @@
+Namespace IxdeLio
+''' <summary>
+''' The editor's panels, one of each, placed at their first call in the empty page of the window
+''' (frmDeviceEditor's *_Sfondo panels) that their tab names.
+''' </summary>
+Module EditorPages
+
+    Private ChannelsPanel As ChannelsControl
+    Private ScalingsPanel As ScalingsControl
+    Private IncrementsPanel As IncrementsControl
+    Private ValuesPanel As Values_Control
+
+    Private Function Placed(Of T As {Control, New})(ByRef panel As T, ByVal page As Panel) As T
+        If panel Is Nothing Then
+            panel = New T With {.Dock = DockStyle.Fill}
+            page.Controls.Add(panel)
+        End If
+        Return panel
+    End Function
+
+    Public Function GetChannelsControl() As ChannelsControl
+        Return Placed(ChannelsPanel, frmDeviceEditor.Channels_Sfondo)
+    End Function
+
+    Public Function GetScalingsControl() As ScalingsControl
+        Return Placed(ScalingsPanel, frmDeviceEditor.Scalings_Sfondo)
+    End Function
+
+    Public Function GetIncrementsControl() As IncrementsControl
+        Return Placed(IncrementsPanel, frmDeviceEditor.Increments_Sfondo)
+    End Function
+
+    Public Function GetCalibrationValuesControl() As Values_Control
+        Return Placed(ValuesPanel, frmDeviceEditor.Values_Sfondo)
+    End Function
+
+End Module
+End Namespace
