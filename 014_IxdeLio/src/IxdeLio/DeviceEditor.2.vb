@@ -57,10 +57,10 @@ Partial Friend Class frmDeviceEditor
             ' Nothing changes when the base has more than one child. The message only offers OK in
             ' that case.
             If DeviceDb.GetDevice_ChildrenCount(s) > 1 Then
-                ShowLocalizedMessage(MessageKeys.AttentionMessageTitle, MessageKeys.MatchDbLibrary, EditorState.MessageLabel, MsgBoxStyle.OkOnly, 55, Nothing)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 55, Nothing)
 
             Else
-                If ShowLocalizedMessage(MessageKeys.AttentionMessageTitle, MessageKeys.MatchDbLibrary, EditorState.MessageLabel, MsgBoxStyle.YesNo, 54, Nothing) = MsgBoxResult.Yes Then
+                If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 54, Nothing) = MsgBoxResult.Yes Then
                     ac = New BarForm("")
                     ac.Show()
                     ac.Refresh()
@@ -222,11 +222,11 @@ Partial Friend Class frmDeviceEditor
 
     Private Sub ExpertMode_Click(ByVal e As Object, ByVal m As System.EventArgs) Handles ExpertMode.Click
         If ExpertModeActive Then
-            ExpertMode.Text = GetResString(Me.Name, "BUTTON_EXPERTMODE_OFF", Nothing) 'DisattivaExpert Mode
+            ExpertMode.Text = GetLangItem(Me.Name, "BUTTON_EXPERTMODE_OFF", Nothing) 'DisattivaExpert Mode
             ExpertMode.Image = My.Resources.glasses_disable
             ExpertModeActive = False
         Else
-            ExpertMode.Text = GetResString(Me.Name, "BUTTON_EXPERTMODE_ON", Nothing) 'AttivaExpert Mode
+            ExpertMode.Text = GetLangItem(Me.Name, "BUTTON_EXPERTMODE_ON", Nothing) 'AttivaExpert Mode
             ExpertMode.Image = My.Resources.glasses
 
             ExpertModeActive = True

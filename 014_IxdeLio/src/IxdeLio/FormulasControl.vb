@@ -63,7 +63,7 @@ Public Class FormulasControl
                 ' A True result is taken as a name clash: message 11 is shown and nothing is
                 ' changed.
                 If CaricaPaginaRicerca("CalibrationFormulas", fr, new_nome_Formula, cur_nome_Formula) Then
-                    MostraMessaggio(FILE_LINGUA, SECTIONFORM, LINGUA_CORRENTE, MsgBoxStyle.OkOnly, 11, {""})
+                    Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 11, {""})
                     Cursor.Current = cur
                     In_SUBMIT_FormulaID = False
                     Formulas_Navigator_text.Enabled = Not In_SUBMIT_FormulaID
@@ -73,7 +73,7 @@ Public Class FormulasControl
             Dim filtro_ric As String
             Cursor.Current = Cursors.WaitCursor
             Dim dt As DataTable
-            For Each dt In DEV_TABLE.Tables
+            For Each dt In DeviceDataSet.Tables
                 If dt.TableName <> "CalibrationFormulas" Then
                     If dt.TableName.Contains("Calibration") Then
                         If dt.Columns.Contains("Var_FormulaID") Then
@@ -129,7 +129,7 @@ Public Class FormulasControl
             Next
 
             filtro_ric = "ID='" & cur_nome_Formula & "'"
-            Dim RowsLocked() As DataRow = DEV_TABLE.Tables("CalibrationFormulas").Select(filtro_ric)
+            Dim RowsLocked() As DataRow = DeviceDataSet.Tables("CalibrationFormulas").Select(filtro_ric)
             If RowsLocked.Length > 0 Then
                 RowsLocked(0).BeginEdit()
                 RowsLocked(0).Item("ID") = nome_Formula
@@ -150,14 +150,14 @@ Public Class FormulasControl
     ''' </summary>
     Private Sub Formulas_Navigator_Elimina_Click(sender As Object, e As EventArgs) Handles Formulas_Navigator_Elimina.Click
         Dim nomeTabella As String = "CalibrationFormulas"
-        If Not DEV_TABLE.Tables.Contains(nomeTabella) Then Exit Sub
+        If Not DeviceDataSet.Tables.Contains(nomeTabella) Then Exit Sub
         If Formulas_Navigator.BindingSource.List.Count > 0 Then
             Dim row_temp As DataRow = CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row
             Dim Formuladaeliminare As String = CType(row_temp, DataRow).Item("ID")
             Dim CanDelete As Boolean = True
             Dim strcan As String = ""
             Dim listaReferenze As New List(Of RelatedObjectsType)
-            trova_riferimento(DEV_TABLE, Formuladaeliminare, listaReferenze)
+            trova_riferimento(DeviceDataSet, Formuladaeliminare, listaReferenze)
             CanDelete = (listaReferenze.Count = 0)
             If Not CanDelete Then
                 ' Sized to Count - 1 because a VB array bound is the last index. For example, 3
@@ -167,7 +167,7 @@ Public Class FormulasControl
                     appo_str_arr(i) = listaReferenze(i).FACTORY_NAME
                 Next
                 strcan = Join(appo_str_arr, " ")
-                MostraMessaggio(FILE_LINGUA, SECTIONFORM, LINGUA_CORRENTE, MsgBoxStyle.OkOnly, 13, {vbCrLf & strcan})
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 13, {vbCrLf & strcan})
             Else
                 ' DataRow.Delete removes a row that was added and never accepted. Any other row is
                 ' only marked Deleted until changes are accepted.
@@ -217,16 +217,16 @@ Public Class FormulasControl
     Public Sub AggiornaListaFormulaCollegati()
         FormulaRelatedObjectsList.Rows.Clear()
         FormulaRelatedObjectsList.Columns.Clear()
-        FormulaRelatedObjectsList.Columns.Add("FactoryName", LANG_STRING("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing))
+        FormulaRelatedObjectsList.Columns.Add("FactoryName", GetLangItem("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing))
         FormulaRelatedObjectsList.Columns.Add("TableName", "")
         FormulaRelatedObjectsList.Columns("TableName").Visible = False
-        FormulaRelatedObjectsList.Columns.Add("TableTranslatedName", LANG_STRING("frmDeviceEditor", "LABEL_X_CONTAINERNAME", Nothing))
+        FormulaRelatedObjectsList.Columns.Add("TableTranslatedName", GetLangItem("frmDeviceEditor", "LABEL_X_CONTAINERNAME", Nothing))
         FormulaRelatedObjectsList.Columns.Add("DimensionIndex", "")
         FormulaRelatedObjectsList.Columns("DimensionIndex").ValueType = System.Type.GetType("System.Int16")
         FormulaRelatedObjectsList.Columns("DimensionIndex").Visible = False
         FormulaRelatedObjectsList.Columns.Add("DimensionIndexTranslatedName", "")
-        FormulaRelatedObjectsList.Columns.Add("Descriptor", LANG_STRING("frmDeviceEditor", "LABEL_X_DESCRIPTORNAME", Nothing))
-        FormulaRelatedObjectsList.Columns.Add("Offset", LANG_STRING("frmDeviceEditor", "LABEL_X_RELATIVEADDRESS", Nothing))
+        FormulaRelatedObjectsList.Columns.Add("Descriptor", GetLangItem("frmDeviceEditor", "LABEL_X_DESCRIPTORNAME", Nothing))
+        FormulaRelatedObjectsList.Columns.Add("Offset", GetLangItem("frmDeviceEditor", "LABEL_X_RELATIVEADDRESS", Nothing))
         ' The grid is hidden and column autosizing is off while rows are filled. Sizing is
         ' switched to AllCells once, at the end.
         FormulaRelatedObjectsList.Visible = False
@@ -268,22 +268,22 @@ Public Class FormulasControl
                                     ' name and the offset stay empty.
                                     Select Case R.TABLE_NAME
                                         Case "Channels"
-                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = LANG_STRING("frmDeviceEditor", "TAB_CHANNELS", Nothing)
+                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_CHANNELS", Nothing)
                                             FormulaRelatedObjectsList.Rows(i_inList).Cells("Offset").Value = R.TAB_ADRESS
                                         Case "CalibrationValues"
-                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = LANG_STRING("frmDeviceEditor", "TAB_VALUES", Nothing)
+                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_VALUES", Nothing)
                                             FormulaRelatedObjectsList.Rows(i_inList).Cells("Offset").Value = R.OffsetByte
                                         Case "CalibrationCurves"
-                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = LANG_STRING("frmDeviceEditor", "TAB_CURVES", Nothing)
+                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_CURVES", Nothing)
                                             FormulaRelatedObjectsList.Rows(i_inList).Cells("Offset").Value = R.OffsetByte
                                         Case "CalibrationMaps"
-                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = LANG_STRING("frmDeviceEditor", "TAB_MAPS", Nothing)
+                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_MAPS", Nothing)
                                             FormulaRelatedObjectsList.Rows(i_inList).Cells("Offset").Value = R.OffsetByte
                                         Case "CalibrationCuboids"
-                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = LANG_STRING("frmDeviceEditor", "TAB_CUBOIDS", Nothing)
+                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_CUBOIDS", Nothing)
                                             FormulaRelatedObjectsList.Rows(i_inList).Cells("Offset").Value = R.OffsetByte
                                         Case "CalibrationSharedAxes"
-                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = LANG_STRING("frmDeviceEditor", "TAB_SHAREDAXES", Nothing)
+                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_SHAREDAXES", Nothing)
                                             FormulaRelatedObjectsList.Rows(i_inList).Cells("Offset").Value = R.OffsetByte
                                         Case Else
                                     End Select
@@ -293,13 +293,13 @@ Public Class FormulasControl
                                     ' labels. Any other value leaves the name blank.
                                     Select Case R.DimensionIndex
                                         Case 0
-                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("DimensionIndexTranslatedName").Value = LANG_STRING("frmDeviceEditor", "TAB_C_VAR", Nothing)
+                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("DimensionIndexTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_C_VAR", Nothing)
                                         Case 1
-                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("DimensionIndexTranslatedName").Value = LANG_STRING("frmDeviceEditor", "TAB_C_BP1", Nothing)
+                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("DimensionIndexTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_C_BP1", Nothing)
                                         Case 2
-                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("DimensionIndexTranslatedName").Value = LANG_STRING("frmDeviceEditor", "TAB_C_BP2", Nothing)
+                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("DimensionIndexTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_C_BP2", Nothing)
                                         Case 3
-                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("DimensionIndexTranslatedName").Value = LANG_STRING("frmDeviceEditor", "TAB_C_BP3", Nothing)
+                                            FormulaRelatedObjectsList.Rows(i_inList).Cells("DimensionIndexTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_C_BP3", Nothing)
                                         Case Else
                                             FormulaRelatedObjectsList.Rows(i_inList).Cells("DimensionIndexTranslatedName").Value = ""
                                     End Select
@@ -323,7 +323,7 @@ Public Class FormulasControl
     ''' </summary>
     Private Sub Formulas_Navigator_Aggiungi_Click(sender As Object, e As EventArgs) Handles Formulas_Navigator_Aggiungi.Click
         Dim nomeTabella As String = "CalibrationFormulas"
-        If Not DEV_TABLE.Tables.Contains(nomeTabella) Then Exit Sub
+        If Not DeviceDataSet.Tables.Contains(nomeTabella) Then Exit Sub
         Dim nome_Formula As String
         Dim Formula As String = ""
         Dim InverseFormula As String = ""
@@ -337,20 +337,20 @@ Public Class FormulasControl
             If nome_Formula = "" Then Exit Sub
             Dim filtro_ric As String = "ID='" & nome_Formula & "'"
             If CaricaPaginaRicerca("CalibrationFormulas", filtro_ric, nome_Formula, "") Then
-                MostraMessaggio(FILE_LINGUA, SECTIONFORM, LINGUA_CORRENTE, MsgBoxStyle.OkOnly, 11, {""})
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 11, {""})
             Else
                 Exit Do
             End If
         Loop
-        Dim lVarNewRow As DataRow = DEV_TABLE.Tables.Item(nomeTabella).NewRow()
+        Dim lVarNewRow As DataRow = DeviceDataSet.Tables.Item(nomeTabella).NewRow()
         lVarNewRow.Item("ID") = nome_Formula
         lVarNewRow.Item("CalibrationTypeID") = DEVICETYPEID
         lVarNewRow.Item("Formula") = Formula
         lVarNewRow.Item("InverseFormula") = InverseFormula
-        DEV_TABLE.Tables.Item(nomeTabella).Rows.Add(lVarNewRow)
+        DeviceDataSet.Tables.Item(nomeTabella).Rows.Add(lVarNewRow)
         ' Setting Position to the last table index selects the new row only while the binding list
         ' shows table rows in insertion order.
-        g_chartino.Formulas_Navigator.BindingSource.Position = DEV_TABLE.Tables.Item(nomeTabella).Rows.Count - 1
+        g_chartino.Formulas_Navigator.BindingSource.Position = DeviceDataSet.Tables.Item(nomeTabella).Rows.Count - 1
         CaricaPagina(True)
         SetTabellaDirty()
         CambiaRecordSecco()
@@ -361,7 +361,7 @@ Public Class FormulasControl
     ''' refreshed afterwards.
     ''' </summary>
     Sub CambiaRecordSecco()
-        If Not Main_Form.Enabled Then Exit Sub
+        If Not frmDeviceEditor.Enabled Then Exit Sub
         ' Tab order is switched on for the copy, and its previous state is restored after it.
         Dim ABIL_OLD As Boolean = TabOrderAbilitato(True)
         If CaricamentoInCorso Then
@@ -388,25 +388,25 @@ Public Class FormulasControl
     ''' index 1), and pass 3 finds nothing and ends the loop.
     ''' </summary>
     Private Sub Formulas_Navigator_EliminaInutilizzati_Click(sender As Object, e As EventArgs) Handles Formulas_Navigator_EliminaInutilizzati.Click
-        Main_Form.Enabled = False
+        frmDeviceEditor.Enabled = False
         Me.Cursor = Cursors.WaitCursor
         Dim trovato As Boolean
         Do
             trovato = False
             Dim i As Integer
             Dim this_Formula As String
-            For i = 0 To DEV_TABLE.Tables("CalibrationFormulas").Rows.Count - 1
-                this_Formula = DEV_TABLE.Tables("CalibrationFormulas").Rows(i).Item("ID")
-                Dim CalibrationID As String = DEV_TABLE.Tables("CalibrationFormulas").Rows(i).Item("CalibrationTypeID")
+            For i = 0 To DeviceDataSet.Tables("CalibrationFormulas").Rows.Count - 1
+                this_Formula = DeviceDataSet.Tables("CalibrationFormulas").Rows(i).Item("ID")
+                Dim CalibrationID As String = DeviceDataSet.Tables("CalibrationFormulas").Rows(i).Item("CalibrationTypeID")
                 Dim listaReferenze As New List(Of RelatedObjectsType)
                 ' References are searched with the row's own CalibrationTypeID rather than
                 ' DEVICETYPEID.
                 trova_riferimento_formula(this_Formula, CalibrationID, listaReferenze)
                 If listaReferenze.Count = 0 Then
-                    DEV_TABLE.Tables("CalibrationFormulas").Rows(i).Delete()
+                    DeviceDataSet.Tables("CalibrationFormulas").Rows(i).Delete()
                     ' AcceptChanges is called on the whole DEV_TABLE, so every pending change in
                     ' every table is committed here, not only this deletion.
-                    DEV_TABLE.AcceptChanges()
+                    DeviceDataSet.AcceptChanges()
                     CaricaPagina(True)
                     DELETE_COUNTER = True
                     DeletingLog = DeletingLog & vbCrLf & "CalibrationFormulas Delete " & this_Formula
@@ -418,7 +418,7 @@ Public Class FormulasControl
         Me.Cursor = Cursors.Default
         ' Main_Form must be enabled again before CambiaRecordSecco, which returns without doing
         ' anything while Main_Form is disabled.
-        Main_Form.Enabled = True
+        frmDeviceEditor.Enabled = True
         SetTabellaDirty()
         CambiaRecordSecco()
     End Sub
@@ -454,12 +454,12 @@ Public Class FormulasControl
         ' (IsArray=False)". A null Var_FormulaID does not compare equal to '' in this filter.
         Dim selectionString As String = "(CalibrationTypeID='" & DEVICETYPEID & "') AND (Var_ScalingID='" & NOMEFormulaCorrenteInForm() & "') AND (Var_FormulaID='') AND (IsArray=False)"
         AvailableVariables.Items.Clear()
-        For Each externalvar As DataRow In DEV_TABLE.Tables("CalibrationValues").Select(selectionString)
+        For Each externalvar As DataRow In DeviceDataSet.Tables("CalibrationValues").Select(selectionString)
             AvailableVariables.Items.Add(externalvar("FactoryName"))
         Next
         ' The inverse-formula list is filled from the same selection.
         AvailableVariablesI.Items.Clear()
-        For Each externalvar As DataRow In DEV_TABLE.Tables("CalibrationValues").Select(selectionString)
+        For Each externalvar As DataRow In DeviceDataSet.Tables("CalibrationValues").Select(selectionString)
             AvailableVariablesI.Items.Add(externalvar("FactoryName"))
         Next
     End Sub
@@ -542,7 +542,7 @@ Public Class FormulasControl
             If FormulaRelatedObjectsList.CurrentCell.RowIndex >= 0 Then
                 Select Case CStr(FormulaRelatedObjectsList.CurrentRow.Cells.Item("TableName").Value)
                     Case "Channels"
-                        Main_Form.MainTabs.SelectedTab = Main_Form.MainTabs.TabPages("TabPageChannels")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageChannels")
                         For i As Integer = 0 To g_Channels.ChannelsNavigator.BindingSource.Count - 1
                             Dim row As DataRow = CType(g_Channels.ChannelsNavigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("TabAdr")) = offset_add Then
@@ -551,8 +551,8 @@ Public Class FormulasControl
                             End If
                         Next
                     Case "CalibrationValues"
-                        Main_Form.MainTabs.SelectedTab = Main_Form.MainTabs.TabPages("TabPageCalibrations")
-                        Main_Form.TabCalibrationsObjects.SelectedTab = Main_Form.TabCalibrationsObjects.TabPages("TabPageCalibrationValues")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
+                        frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationValues")
                         For i As Integer = 0 To g_Values.Values_Navigator.BindingSource.Count - 1
                             Dim row As DataRow = CType(g_Values.Values_Navigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("OffsetByte")) = offset_add Then
@@ -561,8 +561,8 @@ Public Class FormulasControl
                             End If
                         Next
                     Case "CalibrationCurves"
-                        Main_Form.MainTabs.SelectedTab = Main_Form.MainTabs.TabPages("TabPageCalibrations")
-                        Main_Form.TabCalibrationsObjects.SelectedTab = Main_Form.TabCalibrationsObjects.TabPages("TabPageCalibrationCurves")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
+                        frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCurves")
                         For i As Integer = 0 To g_Curves.MyNavigator.BindingSource.Count - 1
                             Dim row As DataRow = CType(g_Curves.MyNavigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("OffsetByte")) = offset_add Then
@@ -572,8 +572,8 @@ Public Class FormulasControl
                             End If
                         Next
                     Case "CalibrationMaps"
-                        Main_Form.MainTabs.SelectedTab = Main_Form.MainTabs.TabPages("TabPageCalibrations")
-                        Main_Form.TabCalibrationsObjects.SelectedTab = Main_Form.TabCalibrationsObjects.TabPages("TabPageCalibrationMaps")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
+                        frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationMaps")
                         For i As Integer = 0 To g_Maps.MyNavigator.BindingSource.Count - 1
                             Dim row As DataRow = CType(g_Maps.MyNavigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("OffsetByte")) = offset_add Then
@@ -583,8 +583,8 @@ Public Class FormulasControl
                             End If
                         Next
                     Case "CalibrationCuboids"
-                        Main_Form.MainTabs.SelectedTab = Main_Form.MainTabs.TabPages("TabPageCalibrations")
-                        Main_Form.TabCalibrationsObjects.SelectedTab = Main_Form.TabCalibrationsObjects.TabPages("TabPageCalibrationCuboids")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
+                        frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCuboids")
                         For i As Integer = 0 To g_Cuboids.MyNavigator.BindingSource.Count - 1
                             Dim row As DataRow = CType(g_Cuboids.MyNavigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("OffsetByte")) = offset_add Then
@@ -594,12 +594,12 @@ Public Class FormulasControl
                             End If
                         Next
                     Case "CalibrationSharedAxes"
-                        Main_Form.MainTabs.SelectedTab = Main_Form.MainTabs.TabPages("TabPageCalibrations")
+                        frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
 
                         ' The shared-axes page may be absent; in that case the main tab has
                         ' already changed and nothing else happens.
-                        If Main_Form.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes") Is Nothing Then Exit Sub
-                        Main_Form.TabCalibrationsObjects.SelectedTab = Main_Form.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes")
+                        If frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes") Is Nothing Then Exit Sub
+                        frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes")
                         For i As Integer = 0 To g_SharedAxes.MyNavigator.BindingSource.Count - 1
                             Dim row As DataRow = CType(g_SharedAxes.MyNavigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("OffsetByte")) = offset_add Then
@@ -634,13 +634,13 @@ Public Class FormulasControl
         InitTXT23(Me)
         Carico_lingua_form(FILE_LINGUA, LINGUA_CORRENTE, Me, "frmDeviceEditor", True)
 
-        Formula_Help.Text = LANG_STRING("ToolTip", "CALIBRATIONBASEDSCALING", New String() {})
+        Formula_Help.Text = GetLangItem("ToolTip", "CALIBRATIONBASEDSCALING", New String() {})
         ' Add any initialization after the InitializeComponent() call.
         Formulas_Navigator.Visible = True
 
-        Formulas_Navigator_Aggiungi.Text = LANG_STRING(Main_Form.Name, "BUTTON_COMMON_ADD", Nothing)
-        Formulas_Navigator_Elimina.Text = LANG_STRING(Main_Form.Name, "BUTTON_COMMON_DELETE", Nothing)
-        Formulas_Navigator_EliminaInutilizzati.Text = LANG_STRING(Main_Form.Name, "BUTTON_COMMON_DELETE_UNUSED", Nothing)
+        Formulas_Navigator_Aggiungi.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_ADD", Nothing)
+        Formulas_Navigator_Elimina.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE", Nothing)
+        Formulas_Navigator_EliminaInutilizzati.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE_UNUSED", Nothing)
 
         SetToolStripNavigation(Formulas_Navigator)
         ' Until a BindingSource is attached, this leaves delete, rename and editing disabled.

@@ -13,16 +13,16 @@ Public Class IncrementsControl
         Carico_lingua_form(DbLingue, LinguaCorrente, Me, "frmDeviceEditor", True)
         IncrementsNavigator.Visible = True
         ' Set after Carico_lingua_form, so these texts are the ones that remain on the buttons.
-        Increments_Navigator_Aggiungi.Text = LINGUA_generica(FormDeviceEditor.Name, "BUTTON_COMMON_ADD", Nothing)
-        Increments_Navigator_Elimina.Text = LINGUA_generica(FormDeviceEditor.Name, "BUTTON_COMMON_DELETE", Nothing)
-        Increments_Navigator_EliminaInutilizzati.Text = LINGUA_generica(FormDeviceEditor.Name, "BUTTON_COMMON_DELETE_UNUSED", Nothing)
+        Increments_Navigator_Aggiungi.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_ADD", Nothing)
+        Increments_Navigator_Elimina.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE", Nothing)
+        Increments_Navigator_EliminaInutilizzati.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE_UNUSED", Nothing)
         ImpostaNavigatore(IncrementsNavigator)
     End Sub
 
     Private Sub Increments_Navigator_Aggiungi_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Increments_Navigator_Aggiungi.Click
         Dim IncrementsTable As String = "Increments"
         ' Without the Increments table there is nowhere to add the row.
-        If dataGlobal.Tables.Contains(IncrementsTable) = False Then Exit Sub
+        If DeviceDataSet.Tables.Contains(IncrementsTable) = False Then Exit Sub
 
         Dim nuovoID As String
         Dim minimo As Double = 0
@@ -31,7 +31,7 @@ Public Class IncrementsControl
         Dim perc_min As Double = 0.5
         Dim perc_max As Double = 5
         nuovoID = NomeUnivocoIncremento(1, minimo, massimo, perc_min, perc_max)
-        Dim nuovaRiga As DataRow = dataGlobal.Tables(IncrementsTable).NewRow
+        Dim nuovaRiga As DataRow = DeviceDataSet.Tables(IncrementsTable).NewRow
         nuovaRiga("ID") = nuovoID
         ' Type 0 is the absolute kind. AssegnaTipoIncremento treats 1 as percentage and any other
         ' value as absolute.
@@ -57,16 +57,16 @@ Public Class IncrementsControl
 
             If ControlloEsistenza_ID_Tabella("Increments", "ID='" + IDIncrement + "'", IDIncrement, "") Then
                 Dim append_Table() As String = {""}
-                msgBox_UC(DbLingue, TabellaMessaggi, LinguaCorrente, MsgBoxStyle.OkOnly, 11, append_Table)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 11, append_Table)
             Else
                 Exit While
             End If
         End While
         nuovaRiga("ID") = IDIncrement
 
-        dataGlobal.Tables(IncrementsTable).Rows.Add(nuovaRiga)
+        DeviceDataSet.Tables(IncrementsTable).Rows.Add(nuovaRiga)
         ' Count - 1 selects the new row as long as the binding source lists rows in table order.
-        GetIncrementsControl().IncrementsNavigator.BindingSource.Position = dataGlobal.Tables(IncrementsTable).Rows.Count - 1
+        GetIncrementsControl().IncrementsNavigator.BindingSource.Position = DeviceDataSet.Tables(IncrementsTable).Rows.Count - 1
         AggiornaItemsDaRules()
         SetChangedflag(True)
         CommitmodificaFilesuDB_new()
@@ -82,7 +82,7 @@ Public Class IncrementsControl
     End Sub
 
     Private Sub IncrementsControl_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
-        Me.cerca.ToolTipText = LINGUA_generica("frmDeviceEditor", "TXT35", Nothing)
+        Me.cerca.ToolTipText = GetLangItem("frmDeviceEditor", "TXT35", Nothing)
     End Sub
 
     Private Sub RICERCATO_Increment_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles RICERCATO_Increment.KeyDown
@@ -174,7 +174,7 @@ Public Class IncrementsControl
             Dim selez_filtro As String = "ID='" + ID_Nome_NUOVO + "'"
             If ControlloEsistenza_ID_Tabella("Increments", selez_filtro, ID_Nome_NUOVO, ID_Nome_OLD) Then
                 Dim append_Table() As String = {""}
-                msgBox_UC(DbLingue, TabellaMessaggi, LinguaCorrente, MsgBoxStyle.OkOnly, 11, append_Table)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 11, append_Table)
                 System.Windows.Forms.Cursor.Current = byRefCursor
                 bValidanuovonomeIncrement = False
                 Increments_Navigator_text.Enabled = Not bValidanuovonomeIncrement
@@ -186,7 +186,7 @@ Public Class IncrementsControl
         System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
 
         'Rinomino in tutte le tabelle
-        For Each Table1 As DataTable In dataGlobal.Tables
+        For Each Table1 As DataTable In DeviceDataSet.Tables
             ' References in other tables are renamed first: any row whose Var_IncrementID equals
             ' the old name takes the new one. The Increments table itself is skipped here and
             ' renamed below.
@@ -207,7 +207,7 @@ Public Class IncrementsControl
         Dim results() As DataRow
         ' Looks the increment up by its old name. If it is no longer there, only the references
         ' above change.
-        results = dataGlobal.Tables("Increments").Select("ID='" + ID_Nome_OLD + "'")
+        results = DeviceDataSet.Tables("Increments").Select("ID='" + ID_Nome_OLD + "'")
         If results.Length > 0 Then
             results(0).BeginEdit()
             results(0).Item("ID") = nome_Increment
@@ -232,7 +232,7 @@ Public Class IncrementsControl
 
     Private Sub Increments_Navigator_Elimina_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Increments_Navigator_Elimina.Click
         Dim IncrementsTable As String = "Increments"
-        If dataGlobal.Tables.Contains(IncrementsTable) = False Then Exit Sub
+        If DeviceDataSet.Tables.Contains(IncrementsTable) = False Then Exit Sub
 
         If IncrementsNavigator.BindingSource.List.Count > 0 Then
             Dim drv As DataRow = CType(IncrementsNavigator.BindingSource.Current, System.Data.DataRowView).Row
@@ -251,7 +251,7 @@ Public Class IncrementsControl
                 Next
                 stringa = Join(arrayList, " ")
                 Dim append_Table() As String = {vbCrLf + stringa}
-                msgBox_UC(DbLingue, TabellaMessaggi, LinguaCorrente, MsgBoxStyle.OkOnly, 13, append_Table)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 13, append_Table)
                 Exit Sub
             End If
 
@@ -273,13 +273,13 @@ Public Class IncrementsControl
         IncrementRelatedObjectsList.Columns.Clear()
 
         'definizione colonne
-        IncrementRelatedObjectsList.Columns.Add("FactoryName", LINGUA_generica("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing))
+        IncrementRelatedObjectsList.Columns.Add("FactoryName", GetLangItem("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing))
         ' TableName and DimensionIndex are hidden keys read back by AttivaOggetto and
         ' spostainIncremento_Click. The translated columns are for display only.
         IncrementRelatedObjectsList.Columns.Add("TableName", "")
         IncrementRelatedObjectsList.Columns("TableName").Visible = False
 
-        IncrementRelatedObjectsList.Columns.Add("TableTranslatedName", LINGUA_generica("frmDeviceEditor", "LABEL_X_CONTAINERNAME", Nothing))
+        IncrementRelatedObjectsList.Columns.Add("TableTranslatedName", GetLangItem("frmDeviceEditor", "LABEL_X_CONTAINERNAME", Nothing))
 
         IncrementRelatedObjectsList.Columns.Add("DimensionIndex", "")
         IncrementRelatedObjectsList.Columns("DimensionIndex").ValueType = Type.GetType("System.Int16")
@@ -287,8 +287,8 @@ Public Class IncrementsControl
 
         IncrementRelatedObjectsList.Columns.Add("DimensionIndexTranslatedName", "")
 
-        IncrementRelatedObjectsList.Columns.Add("Descriptor", LINGUA_generica("frmDeviceEditor", "LABEL_X_DESCRIPTORNAME", Nothing))
-        IncrementRelatedObjectsList.Columns.Add("Offset", LINGUA_generica("frmDeviceEditor", "LABEL_X_RELATIVEADDRESS", Nothing))
+        IncrementRelatedObjectsList.Columns.Add("Descriptor", GetLangItem("frmDeviceEditor", "LABEL_X_DESCRIPTORNAME", Nothing))
+        IncrementRelatedObjectsList.Columns.Add("Offset", GetLangItem("frmDeviceEditor", "LABEL_X_RELATIVEADDRESS", Nothing))
 
         ' The grid is hidden and autosize is off while filling, so columns are measured once, at
         ' the end.
@@ -328,25 +328,25 @@ Public Class IncrementsControl
                                 IncrementRelatedObjectsList.Rows(index).Cells("Descriptor").Value = element.Descriptor
                                 Select Case element.TableName
                                     Case "Channels"
-                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = LINGUA_generica("frmDeviceEditor", "TAB_CHANNELS", Nothing)
+                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_CHANNELS", Nothing)
                                         ' Channels report AddrOff. Every calibration table reports
                                         ' AddrOff_Byte, which AttivaOggetto compares with
                                         ' OffsetByte.
                                         IncrementRelatedObjectsList.Rows(index).Cells("Offset").Value = element.AddrOff
                                     Case "CalibrationValues"
-                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = LINGUA_generica("frmDeviceEditor", "TAB_VALUES", Nothing)
+                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_VALUES", Nothing)
                                         IncrementRelatedObjectsList.Rows(index).Cells("Offset").Value = element.AddrOff_Byte
                                     Case "CalibrationCurves"
-                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = LINGUA_generica("frmDeviceEditor", "TAB_CURVES", Nothing)
+                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_CURVES", Nothing)
                                         IncrementRelatedObjectsList.Rows(index).Cells("Offset").Value = element.AddrOff_Byte
                                     Case "CalibrationMaps"
-                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = LINGUA_generica("frmDeviceEditor", "TAB_MAPS", Nothing)
+                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_MAPS", Nothing)
                                         IncrementRelatedObjectsList.Rows(index).Cells("Offset").Value = element.AddrOff_Byte
                                     Case "CalibrationCuboids"
-                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = LINGUA_generica("frmDeviceEditor", "TAB_CUBOIDS", Nothing)
+                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_CUBOIDS", Nothing)
                                         IncrementRelatedObjectsList.Rows(index).Cells("Offset").Value = element.AddrOff_Byte
                                     Case "CalibrationSharedAxes"
-                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = LINGUA_generica("frmDeviceEditor", "TAB_SHAREDAXES", Nothing)
+                                        IncrementRelatedObjectsList.Rows(index).Cells("TableTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_SHAREDAXES", Nothing)
                                         IncrementRelatedObjectsList.Rows(index).Cells("Offset").Value = element.AddrOff_Byte
                                 End Select
                                 IncrementRelatedObjectsList.Rows(index).Cells("DimensionIndex").Value = element.DimIndex
@@ -354,13 +354,13 @@ Public Class IncrementsControl
                                 ' value gets an empty label.
                                 Select Case element.DimIndex
                                     Case 0
-                                        IncrementRelatedObjectsList.Rows(index).Cells("DimensionIndexTranslatedName").Value = LINGUA_generica("frmDeviceEditor", "TAB_C_VAR", Nothing)
+                                        IncrementRelatedObjectsList.Rows(index).Cells("DimensionIndexTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_C_VAR", Nothing)
                                     Case 1
-                                        IncrementRelatedObjectsList.Rows(index).Cells("DimensionIndexTranslatedName").Value = LINGUA_generica("frmDeviceEditor", "TAB_C_BP1", Nothing)
+                                        IncrementRelatedObjectsList.Rows(index).Cells("DimensionIndexTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_C_BP1", Nothing)
                                     Case 2
-                                        IncrementRelatedObjectsList.Rows(index).Cells("DimensionIndexTranslatedName").Value = LINGUA_generica("frmDeviceEditor", "TAB_C_BP2", Nothing)
+                                        IncrementRelatedObjectsList.Rows(index).Cells("DimensionIndexTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_C_BP2", Nothing)
                                     Case 3
-                                        IncrementRelatedObjectsList.Rows(index).Cells("DimensionIndexTranslatedName").Value = LINGUA_generica("frmDeviceEditor", "TAB_C_BP3", Nothing)
+                                        IncrementRelatedObjectsList.Rows(index).Cells("DimensionIndexTranslatedName").Value = GetLangItem("frmDeviceEditor", "TAB_C_BP3", Nothing)
                                     Case Else
                                         IncrementRelatedObjectsList.Rows(index).Cells("DimensionIndexTranslatedName").Value = ""
                                 End Select
@@ -470,8 +470,8 @@ Public Class IncrementsControl
             ' and CalibrationSharedAxes do nothing.
             Select Case table_name
                 Case "CalibrationCurves"
-                    FormDeviceEditor.MainTabs.SelectedTab = FormDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
-                    FormDeviceEditor.TabCalibrationsObjects.SelectedTab = FormDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCurves")
+                    frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
+                    frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCurves")
                     ' Selects the first row whose OffsetByte equals the grid's Offset, then the
                     ' tab for the dimension.
                     For k = 0 To GetTabCurve().MyNavigator.BindingSource.Count - 1
@@ -483,8 +483,8 @@ Public Class IncrementsControl
                         End If
                     Next
                 Case "CalibrationMaps"
-                    FormDeviceEditor.MainTabs.SelectedTab = FormDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
-                    FormDeviceEditor.TabCalibrationsObjects.SelectedTab = FormDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationMaps")
+                    frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
+                    frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationMaps")
                     For k = 0 To GetTabMap().MyNavigator.BindingSource.Count - 1
                         Dim drv As DataRow = CType(GetTabMap().MyNavigator.BindingSource.List(k), System.Data.DataRowView).Row
                         If CType(drv("OffsetByte"), Integer) = OffsetAddress Then
@@ -494,8 +494,8 @@ Public Class IncrementsControl
                         End If
                     Next
                 Case "CalibrationCuboids"
-                    FormDeviceEditor.MainTabs.SelectedTab = FormDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
-                    FormDeviceEditor.TabCalibrationsObjects.SelectedTab = FormDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCuboids")
+                    frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
+                    frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCuboids")
                     For k = 0 To GetTabCuboids().MyNavigator.BindingSource.Count - 1
                         Dim drv As DataRow = CType(GetTabCuboids().MyNavigator.BindingSource.List(k), System.Data.DataRowView).Row
                         If CType(drv("OffsetByte"), Integer) = OffsetAddress Then
@@ -517,7 +517,7 @@ Public Class IncrementsControl
     Private Sub Increments_Navigator_EliminaInutilizzati_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Increments_Navigator_EliminaInutilizzati.Click
         ' The editor stays disabled, with the wait cursor shown, until the commit and refresh
         ' below have run.
-        FormDeviceEditor.Enabled = False
+        frmDeviceEditor.Enabled = False
         Me.Cursor = Cursors.WaitCursor
         Dim bConsump As Boolean
 
@@ -528,15 +528,15 @@ Public Class IncrementsControl
             ' removes the deleted row from Rows at once, so a For loop with the old upper bound
             ' would skip the next row and run past the end. With 10 rows of which 3 are unused,
             ' the Do runs 4 times, and the last pass finds nothing.
-            For k = 0 To dataGlobal.Tables("Increments").Rows.Count - 1
-                Dim str_tupla As String = dataGlobal.Tables("Increments").Rows(k)("ID")
+            For k = 0 To DeviceDataSet.Tables("Increments").Rows.Count - 1
+                Dim str_tupla As String = DeviceDataSet.Tables("Increments").Rows(k)("ID")
                 Dim Elenco_Tuple As New List(Of PunteggioOggetto)
                 Call riempi_oggetti_IncrementID(str_tupla, Elenco_Tuple)
                 If Elenco_Tuple.Count = 0 Then
-                    dataGlobal.Tables("Increments").Rows(k).Delete()
+                    DeviceDataSet.Tables("Increments").Rows(k).Delete()
                     ' AcceptChanges acts on the whole dataset. Every pending added, modified or
                     ' deleted row in every table is marked Unchanged here, not only this deletion.
-                    dataGlobal.AcceptChanges()
+                    DeviceDataSet.AcceptChanges()
                     SetChangedflag(True)
                     Changed_remover = True
                     Changed_remover_cause = Changed_remover_cause + vbCrLf + "Increments Delete " + str_tupla
@@ -550,7 +550,7 @@ Public Class IncrementsControl
         CaricaDatiIncremento()
         AggiornaListaIncrementCollegati()
         Me.Cursor = Cursors.Default
-        FormDeviceEditor.Enabled = True
+        frmDeviceEditor.Enabled = True
 
     End Sub
 
@@ -567,15 +567,15 @@ Public Class IncrementsControl
                             ' The menu is rebuilt on each right click, so it lists the increments
                             ' as they are now.
                             ContextMenuStrip1.Items.Clear()
-                            Dim Item1 As New System.Windows.Forms.ToolStripMenuItem(LINGUA_generica("frmDeviceEditor", "MENU_MOVEITEMTOIncrement", Nothing))
+                            Dim Item1 As New System.Windows.Forms.ToolStripMenuItem(GetLangItem("frmDeviceEditor", "MENU_MOVEITEMTOIncrement", Nothing))
                             ContextMenuStrip1.Items.Add(Item1)
 
                             ' define the underlying data row 
                             Dim drv As DataRow = CType(IncrementsNavigator.BindingSource.Current, System.Data.DataRowView).Row
                             Dim IDIncrement As String = drv("ID")
 
-                            For k = 0 To dataGlobal.Tables("Increments").Rows.Count - 1
-                                Dim Increment_ID_tupla As String = dataGlobal.Tables("Increments").Rows(k)("ID")
+                            For k = 0 To DeviceDataSet.Tables("Increments").Rows.Count - 1
+                                Dim Increment_ID_tupla As String = DeviceDataSet.Tables("Increments").Rows(k)("ID")
                                 ' The current increment is left out, so objects cannot be moved
                                 ' onto the increment they already use.
                                 If Increment_ID_tupla <> IDIncrement Then
@@ -619,7 +619,7 @@ Public Class IncrementsControl
             If TableNameInt.Contains("Calibration") Then
                 'ramo calibrazione
                 Dim IndiciInt As Integer = IncrementRelatedObjectsList.Rows(righe).Cells("DimensionIndex").Value
-                Dim table_read As DataTable = dataGlobal.Tables(TableNameInt)
+                Dim table_read As DataTable = DeviceDataSet.Tables(TableNameInt)
                 Select Case IndiciInt
                     Case -1, 0
                         If table_read.Columns.Contains("Var_IncrementID") Then
@@ -680,7 +680,7 @@ Public Class IncrementsControl
             Else
                 'ramo canali
                 If TableNameInt = "Channels" Then
-                    Dim table_read As DataTable = dataGlobal.Tables("Channels")
+                    Dim table_read As DataTable = DeviceDataSet.Tables("Channels")
                     ' Channels are matched on TabAdr, which the grid holds in Offset, filled from
                     ' AddrOff.
                     Dim filteredRows As DataRow() = table_read.Select("TabAdr = " + OffsetAddrInt.ToString + " AND Channel_IncrementID = '" + Initial_ID_Nome + "'")
@@ -690,7 +690,7 @@ Public Class IncrementsControl
                             campo.Item("Channel_IncrementID") = FinalIncrement_name
                             campo.EndEdit()
                             Dim append_rule_item As Boolean = True
-                            SetQuotaItemInizio_Rules(append_rule_item, campo, dataGlobal, False)
+                            SetQuotaItemInizio_Rules(append_rule_item, campo, DeviceDataSet, False)
                             SetChangedflag(True)
                         End If
                     Next

@@ -27,18 +27,18 @@ Partial Public Class ScalingsControl
         ScalingRelatedObjectsList.Visible = False
         ScalingRelatedObjectsList.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
 
-        Dim sChannels As String = mLX("frmDeviceEditor", "TAB_CHANNELS", Nothing)
-        Dim sVirtualChannels As String = mLX("frmDeviceEditor", "TAB_VIRTUALCHANNELS", Nothing)
-        Dim sValues As String = mLX("frmDeviceEditor", "TAB_VALUES", Nothing)
-        Dim sAxes As String = mLX("frmDeviceEditor", "TAB_SHAREDAXES", Nothing)
-        Dim sCurves As String = mLX("frmDeviceEditor", "TAB_CURVES", Nothing)
-        Dim sMaps As String = mLX("frmDeviceEditor", "TAB_MAPS", Nothing)
-        Dim sCuboids As String = mLX("frmDeviceEditor", "TAB_CUBOIDS", Nothing)
+        Dim sChannels As String = GetLangItem("frmDeviceEditor", "TAB_CHANNELS", Nothing)
+        Dim sVirtualChannels As String = GetLangItem("frmDeviceEditor", "TAB_VIRTUALCHANNELS", Nothing)
+        Dim sValues As String = GetLangItem("frmDeviceEditor", "TAB_VALUES", Nothing)
+        Dim sAxes As String = GetLangItem("frmDeviceEditor", "TAB_SHAREDAXES", Nothing)
+        Dim sCurves As String = GetLangItem("frmDeviceEditor", "TAB_CURVES", Nothing)
+        Dim sMaps As String = GetLangItem("frmDeviceEditor", "TAB_MAPS", Nothing)
+        Dim sCuboids As String = GetLangItem("frmDeviceEditor", "TAB_CUBOIDS", Nothing)
 
-        Dim sC_var As String = mLX("frmDeviceEditor", "TAB_C_VAR", Nothing)
-        Dim sC_BP1 As String = mLX("frmDeviceEditor", "TAB_C_BP1", Nothing)
-        Dim sC_BP2 As String = mLX("frmDeviceEditor", "TAB_C_BP2", Nothing)
-        Dim sC_BP3 As String = mLX("frmDeviceEditor", "TAB_C_BP3", Nothing)
+        Dim sC_var As String = GetLangItem("frmDeviceEditor", "TAB_C_VAR", Nothing)
+        Dim sC_BP1 As String = GetLangItem("frmDeviceEditor", "TAB_C_BP1", Nothing)
+        Dim sC_BP2 As String = GetLangItem("frmDeviceEditor", "TAB_C_BP2", Nothing)
+        Dim sC_BP3 As String = GetLangItem("frmDeviceEditor", "TAB_C_BP3", Nothing)
 
         Dim oDataTable As New DataTable
         oDataTable.Columns.Add("FactoryName", Type.GetType("System.String"))
@@ -117,14 +117,14 @@ Partial Public Class ScalingsControl
                         ' The table is bound even when no related objects were found, so the grid
                         ' is emptied rather than left showing the previous scaling's objects.
                         ScalingRelatedObjectsList.DataSource = oDataTable
-                        ScalingRelatedObjectsList.Columns("FactoryName").HeaderText = mLX("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing)
+                        ScalingRelatedObjectsList.Columns("FactoryName").HeaderText = GetLangItem("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing)
                         ScalingRelatedObjectsList.Columns("TableName").Visible = False
-                        ScalingRelatedObjectsList.Columns("TableTranslatedName").HeaderText = mLX("frmDeviceEditor", "LABEL_X_CONTAINERNAME", Nothing)
+                        ScalingRelatedObjectsList.Columns("TableTranslatedName").HeaderText = GetLangItem("frmDeviceEditor", "LABEL_X_CONTAINERNAME", Nothing)
                         ScalingRelatedObjectsList.Columns("DimensionIndex").Visible = False
                         ScalingRelatedObjectsList.Columns("DimensionIndexTranslatedName").HeaderText = ""
 
-                        ScalingRelatedObjectsList.Columns("Descriptor").HeaderText = mLX("frmDeviceEditor", "LABEL_X_DESCRIPTORNAME", Nothing)
-                        ScalingRelatedObjectsList.Columns("Offset").HeaderText = mLX("frmDeviceEditor", "LABEL_X_RELATIVEADDRESS", Nothing)
+                        ScalingRelatedObjectsList.Columns("Descriptor").HeaderText = GetLangItem("frmDeviceEditor", "LABEL_X_DESCRIPTORNAME", Nothing)
+                        ScalingRelatedObjectsList.Columns("Offset").HeaderText = GetLangItem("frmDeviceEditor", "LABEL_X_RELATIVEADDRESS", Nothing)
 
                         ScalingRelatedObjectsList.Columns("FactoryName").AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
 
@@ -179,10 +179,10 @@ Partial Public Class ScalingsControl
     ''' <summary>Sets the scaling type radio buttons according to the current scaling's <c>Type</c> cell.</summary>
     Public Sub AssegnaTipoScalatura()
         If IsProjectOpen Then
-            If GetDeviceEditor().ScalingsNavigator.BindingSource.List.Count > 0 Then
+            If GetScalingsControl().ScalingsNavigator.BindingSource.List.Count > 0 Then
                 ' This reads the device editor's navigator by position. The Count check above is
                 ' what keeps the index valid.
-                Dim row As DataRow = CType(GetDeviceEditor().ScalingsNavigator.BindingSource.List(GetDeviceEditor().ScalingsNavigator.BindingSource.Position), DataRowView).Row
+                Dim row As DataRow = CType(GetScalingsControl().ScalingsNavigator.BindingSource.List(GetScalingsControl().ScalingsNavigator.BindingSource.Position), DataRowView).Row
                 ' Type 2 selects the second radio button. Type 1 and any unrecognised value fall
                 ' back to the first.
                 Select Case CInt(row("Type"))
@@ -280,7 +280,7 @@ Partial Public Class ScalingsControl
                 ' set excludes quotes, so the filter stays well formed.
                 If uTrovaRecord("CalibrationScalings", percorsoFileIntero, inputKey, "") Then
                     Dim msgArgs() As String = {""}
-                    mCroNotI(CondIdTexts.CondIdTitle, CondIdTexts.CondIdPrompt, GeneralTexts.KeyLabel, MsgBoxStyle.OkOnly, 11, msgArgs)
+                    Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 11, msgArgs)
                 Else
                     Exit Do
                 End If
@@ -289,7 +289,7 @@ Partial Public Class ScalingsControl
             OpenProjectData.ProjectData.Tables(tableName).Rows.Add(_FormScalingEditor.selectedRow)
             ' The new row was appended last, so Count - 1 selects it when the binding source lists
             ' rows in table order.
-            GetDeviceEditor().ScalingsNavigator.BindingSource.Position = OpenProjectData.ProjectData.Tables(tableName).Rows.Count - 1
+            GetScalingsControl().ScalingsNavigator.BindingSource.Position = OpenProjectData.ProjectData.Tables(tableName).Rows.Count - 1
             AggiornaDatiScaling()
             LoadScalingsSelectors(True)
             AggiornaEditor()
@@ -331,7 +331,7 @@ Partial Public Class ScalingsControl
     End Sub
 
     Private Sub cerca_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
-        cerca.ToolTipText = mLX("frmDeviceEditor", "TXT35", Nothing)
+        cerca.ToolTipText = GetLangItem("frmDeviceEditor", "TXT35", Nothing)
     End Sub
 
     Private Sub RICERCATO_Scaling_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles RICERCATO_Scaling.KeyDown
@@ -352,15 +352,15 @@ Partial Public Class ScalingsControl
     End Sub
     Private Sub AbilitaPulsantiScaling()
         If GetDeviceEditor() IsNot Nothing Then
-            If GetDeviceEditor().ScalingsNavigator IsNot Nothing Then
-                If GetDeviceEditor().ScalingsNavigator.BindingSource IsNot Nothing Then
+            If GetScalingsControl().ScalingsNavigator IsNot Nothing Then
+                If GetScalingsControl().ScalingsNavigator.BindingSource IsNot Nothing Then
                     ' Delete, delete-unused, edit and rename are enabled only while at least one
                     ' scaling exists. With none, the gain and offset boxes are cleared.
-                    Scalings_Navigator_Elimina.Enabled = (GetDeviceEditor().ScalingsNavigator.BindingSource.Count > 0)
-                    Scalings_Navigator_EliminaInutilizzati.Enabled = (GetDeviceEditor().ScalingsNavigator.BindingSource.Count > 0)
-                    Button_Edit_Scaling.Enabled = (GetDeviceEditor().ScalingsNavigator.BindingSource.Count > 0)
-                    BUTTON_CHANGESCALINGNAME.Enabled = (GetDeviceEditor().ScalingsNavigator.BindingSource.Count > 0)
-                    If GetDeviceEditor().ScalingsNavigator.BindingSource.Count = 0 Then
+                    Scalings_Navigator_Elimina.Enabled = (GetScalingsControl().ScalingsNavigator.BindingSource.Count > 0)
+                    Scalings_Navigator_EliminaInutilizzati.Enabled = (GetScalingsControl().ScalingsNavigator.BindingSource.Count > 0)
+                    Button_Edit_Scaling.Enabled = (GetScalingsControl().ScalingsNavigator.BindingSource.Count > 0)
+                    BUTTON_CHANGESCALINGNAME.Enabled = (GetScalingsControl().ScalingsNavigator.BindingSource.Count > 0)
+                    If GetScalingsControl().ScalingsNavigator.BindingSource.Count = 0 Then
                         SCALING_G1.Text = ""
                         SCALING_G2.Text = ""
                         SCALING_O1.Text = ""

@@ -46,7 +46,7 @@ Partial Public Class Values_Control
         If MainFormWrapper.xConnected Then
             If propertyItem.Name <> "" And propertyItem.Enabled Then
                 Select Case propertyItem.PropertyItemType
-                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.ITEM_COMBOBOX_EX
+                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.COMBOBOX
                         Select Case propertyItem.Name
                             Case ("Notes")
                                 Dim NewValue As String = CType(eventValue, String)
@@ -103,7 +103,7 @@ Partial Public Class Values_Control
                         End Select
 
 
-                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.ITEM_COMBOBOX
+                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.COMBOBOX
                         Select Case propertyItem.Name
                             Case ("Type")
                                 ' Nothing happens when the chosen code already matches the row's
@@ -144,7 +144,7 @@ Partial Public Class Values_Control
                         End Select
 
 
-                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.ITEM_TEXTBOX
+                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.TEXT
                         ' here change item text and revert if necessary - update the datarow if content is valid
                         Dim TextBoxValue As String = CType(eventValue, String)
                         Dim InternalValue As Double
@@ -181,7 +181,7 @@ Partial Public Class Values_Control
                         ' always ends up showing the row's content.
                         ValuesBar.ChangeItem(itemIndex, Nothing, TextBoxValue, Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
 
-                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.ITEM_CHECKBOX
+                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX
                         Dim checkState As Boolean = CType(eventValue, Boolean)
                         If Not Convert.ToBoolean(CType(Values_Navigator.BindingSource.Current, DataRowView).Row(propertyItem.Name)) = checkState Then
                             ' The pending grid edit is committed before the row is written, as in
@@ -198,8 +198,8 @@ Partial Public Class Values_Control
 
                             Modified = True
                         End If
-                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.ITEM_COMBOBOX_EX_LIST
-                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.ITEM_DISPLAY_LIST
+                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.COMBOBOX
+                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.LABEL
                 End Select
 
 
@@ -234,7 +234,7 @@ Partial Public Class Values_Control
 
                         If requestedTypeCodeNumber = 50 Then
                             If NameAndDateRecordAlreadyExistsInCalibrationValues() Then
-                                MsgBoxLingua(LINGUE, LI, TitoloMessaggi, MsgBoxStyle.OkOnly, 90)
+                                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 90)
                                 acceptedTypeCodeNumber = CInt(cvRow("Type"))
                             Else
                                 newToolTip = MainFormWrapper.Msg("ToolTip", "NAMEANDDATEFIELD_CONVENTION")
@@ -243,7 +243,7 @@ Partial Public Class Values_Control
 
                         If requestedTypeCodeNumber = 10 Then
                             If CheckSumRecordAlreadyExistsInCalibrationValues() Then
-                                MsgBoxLingua(LINGUE, LI, TitoloMessaggi, MsgBoxStyle.OkOnly, 91)
+                                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 91)
                                 acceptedTypeCodeNumber = CInt(cvRow("Type"))
                             Else
                                 Dim SubTypeID As ECTCheckSumProvider.CheckSum.CheckSumTypeId = CType(CUShort(cvRow("SubType")), ECTCheckSumProvider.CheckSum.CheckSumTypeId)
@@ -417,20 +417,20 @@ Partial Public Class Values_Control
                 ErroreProtetto = New String(-1) {}
                 ErroreProtetto = New String(0) {}
                 ErroreProtetto(0) = Join(ValuesNotFound.ToArray(), ", ")
-                MsgBoxLingua(LINGUE, LI, TitoloMessaggi, MsgBoxStyle.OkOnly, 94, ErroreProtetto)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 94, ErroreProtetto)
             End If
 
             ' When no selected row can be deleted, the message is shown and nothing is changed.
             If elenco.Count = 0 Then
                 ErroreProtetto = New String() {}
-                MsgBoxLingua(LINGUE, LI, TitoloMessaggi, MsgBoxStyle.OkOnly, 95, ErroreProtetto)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 95, ErroreProtetto)
                 Exit Sub
             Else
                 ErroreProtetto = New String(0) {}
                 ErroreProtetto(0) = CStr(elenco.Count)
                 ' The confirmation defaults to No. The number of rows to delete is passed as the
                 ' message argument; for example, 3 rows gives "3".
-                If MsgBoxLingua(LINGUE, LI, TitoloMessaggi, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 3, ErroreProtetto) = MsgBoxResult.Yes Then
+                If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 3, ErroreProtetto) = MsgBoxResult.Yes Then
 
                     ' The forms are made read-only and the grid is hidden while rows are deleted.
                     ' The earlier read-only state is restored afterwards.
@@ -446,7 +446,7 @@ Partial Public Class Values_Control
                     ' walk correct.
                     For i = elenco.Count - 1 To 0 Step -1
                         j = elenco(i)
-                        If Not DS.Tables("CalibrationValues").Rows(j).RowState = DataRowState.Deleted Then
+                        If Not DeviceDataSet.Tables("CalibrationValues").Rows(j).RowState = DataRowState.Deleted Then
                             Dim nr As DataRow = CType(VALUES_ALL.Rows(j).DataBoundItem, DataRowView).Row
                             nr.Delete()
                         End If
@@ -454,7 +454,7 @@ Partial Public Class Values_Control
                     ' After AcceptChanges the deleted rows are removed from the table and no
                     ' longer carry the Deleted state. RejectChanges cannot bring them back, and
                     ' nothing downstream can see them as deletions.
-                    DS.Tables("CalibrationValues").AcceptChanges()
+                    DeviceDataSet.Tables("CalibrationValues").AcceptChanges()
 
 
                     System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
@@ -465,7 +465,7 @@ Partial Public Class Values_Control
                     RichiamaSalvataggioLayout()
                     ' The flag passed is whether any value is left for the current
                     ' CalibrationTypeID.
-                    NotificaCheStiAltAccorgendo(DS.Tables("CalibrationValues").Select("CalibrationTypeID='" & CalibrationTypeID & "'").Length > 0)
+                    NotificaCheStiAltAccorgendo(DeviceDataSet.Tables("CalibrationValues").Select("CalibrationTypeID='" & CalibrationTypeID & "'").Length > 0)
                     ' With the values filter active, the filter is re-run and the dependent lists
                     ' are rebuilt to match the remaining rows.
                     If DatabaseLogin.FiltroValuesAttivo Then
@@ -485,7 +485,7 @@ Partial Public Class Values_Control
                     Setta_e_valuta_SelectSuSelectedCalibrationScaling()
                     ' The main control refreshes its record only when values of this calibration
                     ' type remain.
-                    If DS.Tables("CalibrationValues").Select("CalibrationTypeID = '" & CalibrationTypeID & "'").Length > 0 Then
+                    If DeviceDataSet.Tables("CalibrationValues").Select("CalibrationTypeID = '" & CalibrationTypeID & "'").Length > 0 Then
                         MainFormWrapper.MainUserControlRef().CambiaRecordSecco()
                     End If
                     SetLayoutNeeded()

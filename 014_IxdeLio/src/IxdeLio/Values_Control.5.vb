@@ -128,10 +128,10 @@ Partial Public Class Values_Control
             AbilitaDisabilita_Elementi_DaFiltroRecord()
             ' Validation and CompleteWithDevice appear only in ELF-only mode with validation
             ' available. Add is hidden in ELF-only mode.
-            Form1.Values_Pulsante_validazione.Visible = OnlyELFSections And ValidazioneDisponibile
-            Form1.Values_Pulsante_Aggiungi.Visible = Not OnlyELFSections
-            Form1.Values_Pulsante_CompleteWithDevice.Visible = OnlyELFSections And ValidazioneDisponibile
-            Form1.Values_pulsante_Esporta.Visible = VerificaSePresenzaAlmenoUnParametroConComportamentoEsportaInFile()
+            frmDeviceEditor.Values_Pulsante_validazione.Visible = OnlyELFSections And ValidazioneDisponibile
+            frmDeviceEditor.Values_Pulsante_Aggiungi.Visible = Not OnlyELFSections
+            frmDeviceEditor.Values_Pulsante_CompleteWithDevice.Visible = OnlyELFSections And ValidazioneDisponibile
+            frmDeviceEditor.Values_pulsante_Esporta.Visible = VerificaSePresenzaAlmenoUnParametroConComportamentoEsportaInFile()
             FiltroCalibrationValuesGroup(VALUES_AvailableGroups)
             VariablesGrid_checkEnabledColumnValue(VALUES_ALL, Me)
             ' Reloads the record after the group filter and enabled column are applied.
@@ -149,7 +149,7 @@ Partial Public Class Values_Control
         ' was.
         If StavamoLavorando Then
             If Not CurrentRecordUsesFormula() Then
-                FormPrincipale.MainTabs.SelectedTab = FormPrincipale.MainTabs.TabPages("TabPageScalings")
+                frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageScalings")
                 For i As Integer = 0 To WindowForScalings.ScalingsNavigator.BindingSource.Count - 1
                     Dim Riga As DataRow = DirectCast(WindowForScalings.ScalingsNavigator.BindingSource.List.Item(i), DataRowView).Row
                     If CStr(Riga.Item("ID")) = ScalingIDFromRow(Riga, "Var_") Then
@@ -158,7 +158,7 @@ Partial Public Class Values_Control
                     End If
                 Next
             Else
-                FormPrincipale.TabCalibrationsObjects.SelectedTab = FormPrincipale.TabCalibrationsObjects.TabPages("TabPageCalibrationFormulas")
+                frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationFormulas")
                 For i As Integer = 0 To WindowForCalibrationFormulas.Formulas_Navigator.BindingSource.Count - 1
                     Dim Riga As DataRow = DirectCast(WindowForCalibrationFormulas.Formulas_Navigator.BindingSource.List.Item(i), DataRowView).Row
                     If CStr(Riga.Item("ID")) = FormulaIDFromRow(Riga, "Var_") Then
@@ -183,25 +183,25 @@ Partial Public Class Values_Control
             ' the user confirms.
             If Not OnlyELFSections Then
                 If datapropertyname = "OffsetByte" Then
-                    Dim risp As MsgBoxResult = MostraMessaggio(TabellaMessaggi, LinguaSelezionata, TitoloMessaggi, MsgBoxStyle.YesNo, 5, _
+                    Dim risp As MsgBoxResult = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 5, _
                                                     {VALUES_ALL.Columns.Item(MOUSECLICKEDCOL_Index).HeaderText})
                     If risp = MsgBoxResult.No Then Exit Sub
                     ' The main form stays disabled while the table is empty and being refilled.
-                    FormPrincipale.Enabled = False
+                    frmDeviceEditor.Enabled = False
                     ' Sorts the underlying table, not just the grid view. The rows are cleared and
                     ' re-added in ascending OffsetByte order, so the new order persists.
-                    Dim ORDERED_DATATABLE As DataTable = QEX.Tables("CalibrationValues").Copy
-                    CopyTables(QEX.Tables("CalibrationValues"), ORDERED_DATATABLE, "")
+                    Dim ORDERED_DATATABLE As DataTable = DeviceDataSet.Tables("CalibrationValues").Copy
+                    CopyTables(DeviceDataSet.Tables("CalibrationValues"), ORDERED_DATATABLE, "")
                     SortDataTable(ORDERED_DATATABLE, datapropertyname, " ASC")
-                    QEX.Tables("CalibrationValues").Clear()
-                    CopyTables(ORDERED_DATATABLE, QEX.Tables("CalibrationValues"), "")
+                    DeviceDataSet.Tables("CalibrationValues").Clear()
+                    CopyTables(ORDERED_DATATABLE, DeviceDataSet.Tables("CalibrationValues"), "")
                     CambioCalibrationValues(True)
                     ' The re-added rows are marked unchanged, while CambioCalibrationValues has
                     ' already recorded the modification.
-                    QEX.Tables("CalibrationValues").AcceptChanges()
+                    DeviceDataSet.Tables("CalibrationValues").AcceptChanges()
                     VisualizzaNPartNumerToolstrip()
                     RinominaFigliICalIndexCalibrationValuesTabPages()
-                    FormPrincipale.Enabled = True
+                    frmDeviceEditor.Enabled = True
                     CambiaRecordSecco()
                 End If
             End If
@@ -286,13 +286,13 @@ Partial Public Class Values_Control
             Next
             ParticalMessage = ParticalMessage & ((ControlChars.NewLine))
             If ListaRigheDaRiscalare.Count = 0 Then
-                MostraMessaggio(TabellaMessaggi, LinguaSelezionata, TitoloMessaggi, MsgBoxStyle.OkOnly, 151, [paramArray])
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 151, [paramArray])
             Else
                 [paramArray] = New String(0) {}
                 [paramArray](0) = CStr(ListaRigheDaRiscalare.Count)
                 ' DefaultButton2 makes No the default answer. The message gets the number of rows
                 ' to rescale.
-                If MostraMessaggio(TabellaMessaggi, LinguaSelezionata, TitoloMessaggi, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 150, [paramArray]) = MsgBoxResult.Yes Then
+                If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 150, [paramArray]) = MsgBoxResult.Yes Then
                     Dim VariablesChanged As Boolean
                     Dim StatoOrdinamentoPrecedente As Boolean = GrigliaNonOrdinata(True)
 
@@ -310,7 +310,7 @@ Partial Public Class Values_Control
                         ' The grid row index is used here to index the table rows, so this assumes
                         ' grid rows and table rows are in the same order. That is why the grid is
                         ' reordered before the selection is read.
-                        If QEX.Tables("CalibrationValues").Rows(RigaGriglia).RowState <> DataRowState.Deleted Then
+                        If DeviceDataSet.Tables("CalibrationValues").Rows(RigaGriglia).RowState <> DataRowState.Deleted Then
                             Dim Riga As DataRow = DirectCast(VALUES_ALL.Rows(RigaGriglia).DataBoundItem, DataRowView).Row
                             ' Each edit limit is reset to the full range. For example, Min -10,
                             ' Max 10, MinEdit 0 and MaxEdit 5 become MinEdit -10 and MaxEdit 10.
@@ -321,7 +321,7 @@ Partial Public Class Values_Control
                     ' AcceptChanges and the change notice run only if at least one limit was
                     ' actually written.
                     If VariablesChanged Then
-                        QEX.Tables("CalibrationValues").AcceptChanges()
+                        DeviceDataSet.Tables("CalibrationValues").AcceptChanges()
                         CambioCalibrationValues(True)
                         VisualizzaNPartNumerToolstrip()
                     End If
@@ -332,8 +332,8 @@ Partial Public Class Values_Control
                     VALUES_ALL.Visible = True
                     ColorZeroAndScaledValuesDataGridView(VALUES_ALL)
                     ' The record is reloaded only if some row has the current CalibrationTypeID.
-                    If QEX.Tables("CalibrationValues").Select("CalibrationTypeID = '" & IDCalibrationTypeID & "'").Length > 0 Then
-                        Form1.CambiaRecordSecco()
+                    If DeviceDataSet.Tables("CalibrationValues").Select("CalibrationTypeID = '" & IDCalibrationTypeID & "'").Length > 0 Then
+                        frmDeviceEditor.CambiaRecordSecco()
                     End If
                 End If
             End If
