@@ -15,17 +15,7 @@ Public Class IxdeLioData
     Private Shared ReadOnly Root As String = Path.GetFullPath(Path.Combine(AppContext.BaseDirectory, "..", "..", ".."))
 
     Public Sub New()
-        Dim source As String = Path.Combine(Root, "011_DeviceAssignment", "data")
-        ' User and templates are links to USER and Templates: they are made again, not copied.
-        Dim links As String() = {Path.Combine(source, "User"), Path.Combine(source, "templates")}
-        For Each dir As String In Directory.GetDirectories(source, "*", SearchOption.AllDirectories)
-            If Not links.Any(Function(l) dir.StartsWith(l)) Then Directory.CreateDirectory(dir.Replace(source, DataDir))
-        Next
-        For Each file As String In Directory.GetFiles(source, "*", SearchOption.AllDirectories)
-            If Not links.Any(Function(l) file.StartsWith(l)) Then System.IO.File.Copy(file, file.Replace(source, DataDir))
-        Next
-        Process.Start("ln", "-s USER """ & Path.Combine(DataDir, "User") & """").WaitForExit()
-        Process.Start("ln", "-s Templates """ & Path.Combine(DataDir, "templates") & """").WaitForExit()
+        MainMenuStart.CopyShippedData(DataDir)
         Process.Start("ln", "-s """ & Path.Combine(Root, "Bin") & """ """ & Path.Combine(DataDir, "Bin") & """").WaitForExit()
         Environment.CurrentDirectory = DataDir
         RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", ".")

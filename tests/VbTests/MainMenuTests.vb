@@ -18,18 +18,23 @@ Public Class MainMenuStart
     Private ReadOnly oldDir As String = Environment.CurrentDirectory
     Private ReadOnly oldPath As Object = RegistryUtilityModule.GetJalriRiaSettingRegistryValue("Path", Nothing)
 
-    Public Sub New()
+    ''' <summary>Copies the shipped data folder (011_DeviceAssignment/data) into folder, as the README makes it.</summary>
+    Public Shared Sub CopyShippedData(ByVal folder As String)
         Dim source As String = Path.Combine(AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data")
         ' User and templates are links to USER and Templates: they are made again, not copied.
         Dim links As String() = {Path.Combine(source, "User"), Path.Combine(source, "templates")}
         For Each dir As String In Directory.GetDirectories(source, "*", SearchOption.AllDirectories)
-            If Not links.Any(Function(l) dir.StartsWith(l)) Then Directory.CreateDirectory(dir.Replace(source, DataDir))
+            If Not links.Any(Function(l) dir.StartsWith(l)) Then Directory.CreateDirectory(dir.Replace(source, folder))
         Next
         For Each file As String In Directory.GetFiles(source, "*", SearchOption.AllDirectories)
-            If Not links.Any(Function(l) file.StartsWith(l)) Then System.IO.File.Copy(file, file.Replace(source, DataDir))
+            If Not links.Any(Function(l) file.StartsWith(l)) Then System.IO.File.Copy(file, file.Replace(source, folder))
         Next
-        Process.Start("ln", "-s USER """ & Path.Combine(DataDir, "User") & """").WaitForExit()
-        Process.Start("ln", "-s Templates """ & Path.Combine(DataDir, "templates") & """").WaitForExit()
+        Process.Start("ln", "-s USER """ & Path.Combine(folder, "User") & """").WaitForExit()
+        Process.Start("ln", "-s Templates """ & Path.Combine(folder, "templates") & """").WaitForExit()
+    End Sub
+
+    Public Sub New()
+        CopyShippedData(DataDir)
         Environment.CurrentDirectory = DataDir
         RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", ".")
         MainMenuStartup.GeneralSettings = New ECTGPSettings(Environment.SpecialFolder.ApplicationData, "ECTMainMenuTests")
