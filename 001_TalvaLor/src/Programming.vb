@@ -388,7 +388,7 @@ Partial Public Class Programming
 
 
             ' If the window is not found, nothing is sent.
-            Dim hwnd1s As IntPtr = GetWindowHandleFromWindowName(vbNullString, "EFI_ECTDN_MAINMENU_MSG_MANAGER")
+            Dim hwnd1s As IntPtr = GetWindowHandleFromWindowName(vbNullString, "ELVENO_ECTDN_MAINMENU_MSG_MANAGER")
             Dim ff1s As Int32 = hwnd1s.ToInt32
 
 

@@ -80,13 +80,13 @@ Friend Module RemotingBootstrap
     ''' first match ends the search.
     ''' </summary>
     Function IsAnyToolWindowOpen() As Boolean
-        If GetWindowHandleFromWindowName(vbNullString, "EFI_ECTDN_CALIBRATION_MSG_MANAGER").ToInt32 <> 0 Then
+        If GetWindowHandleFromWindowName(vbNullString, "ELVENO_ECTDN_CALIBRATION_MSG_MANAGER").ToInt32 <> 0 Then
             Return True
-        ElseIf GetWindowHandleFromWindowName(vbNullString, "EFI_ECTDN_DISPLAY_MSG_MANAGER").ToInt32 <> 0 Then
+        ElseIf GetWindowHandleFromWindowName(vbNullString, "ELVENO_ECTDN_DISPLAY_MSG_MANAGER").ToInt32 <> 0 Then
             Return True
-        ElseIf GetWindowHandleFromWindowName(vbNullString, "EFI_ECTDN_DEVICEEDITOR_MSG_MANAGER").ToInt32 <> 0 Then
+        ElseIf GetWindowHandleFromWindowName(vbNullString, "ELVENO_ECTDN_DEVICEEDITOR_MSG_MANAGER").ToInt32 <> 0 Then
             Return True
-        ElseIf GetWindowHandleFromWindowName(vbNullString, "EFI_ECTDN_PROGRAMMER_MSG_MANAGER").ToInt32 <> 0 Then
+        ElseIf GetWindowHandleFromWindowName(vbNullString, "ELVENO_ECTDN_PROGRAMMER_MSG_MANAGER").ToInt32 <> 0 Then
             Return True
         ElseIf GetWindowHandleFromWindowName(vbNullString, "ECT Charting Tool").ToInt32 <> 0 Then
             Return True
