@@ -296,6 +296,7 @@ Partial Public Class Calibration
         _debugEnabled = in_debugfile
 
         _sharedData = IN_ECTDevicesXMLClassObj
+        CalibECTDevicesXMLClassObj = IN_ECTDevicesXMLClassObj
         Me._remoteDeviceInterface = IN_MyRemotableInterface
         Me._alterDeviceMode = IN_MyAlterParameter
         Me._deviceNames = IN_myLines
