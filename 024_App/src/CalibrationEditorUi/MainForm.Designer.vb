@@ -211,7 +211,7 @@ Partial Class MainForm
         '
         Me.SuperMainLayout.ColumnCount = 1
         Me.SuperMainLayout.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 100.0!))
-        Me.SuperMainLayout.Controls.Add(Me.ContainerSContainer, 0, 0)
+        Me.SuperMainLayout.Controls.Add(Me.ContainerSContainer, 0, 1)
         Me.SuperMainLayout.Controls.Add(Me.MainBarLayout, 0, 0)
         Me.SuperMainLayout.Dock = System.Windows.Forms.DockStyle.Fill
         Me.SuperMainLayout.Location = New System.Drawing.Point(0, 0)
