@@ -90,4 +90,18 @@ Public Class DalmeTraTests
         Assert.Equal("150%", DalmeTraStart.Part(Of Label)(window, "labelZoom").Text)
         Assert.Equal(1.5F, DalmeTraStart.Part(Of DevComponents.Tree.TreeGX)(window, "AlberoMappa").Zoom)
     End Sub
+
+    <Fact>
+    Public Sub OpenerListsTheDevicesOfTheDeviceFolder()
+        ' A device made from the shipped template, as the device manager makes it.
+        Dim deviceDir As String = Path.Combine("DEVICE", "ENGINE.DEV")
+        Directory.CreateDirectory(deviceDir)
+        File.Copy(Path.Combine("Templates", "template.XML"), Path.Combine(deviceDir, "ENGINE.XML"))
+        CalibrationEditor.ApplicationModule.SharedData.LoadDeviceList(Nothing, Nothing, CalibrationEditor.ApplicationModule.CurrentAlterDevice, "TEST", False, False, False)
+        Using opener As New DalmeTra.Opener(0)
+            Dim devices As ComboBox = CType(GetType(DalmeTra.Opener).GetField("deviceList", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(opener), ComboBox)
+            Assert.Equal(1, devices.Items.Count)
+            Assert.StartsWith("ENGINE - ", CStr(devices.SelectedItem))
+        End Using
+    End Sub
 End Class
