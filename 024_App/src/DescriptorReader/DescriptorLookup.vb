@@ -151,6 +151,7 @@ Module DescriptorLookup
         End With
         PopulateTreeNodes(calIndex, root, True)
         root.Expand()
+        tree.Visible = True
     End Sub
 
     ''' <summary>Each group node under node (and node itself) is filled again with its objects.</summary>
