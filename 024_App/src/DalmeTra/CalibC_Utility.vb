@@ -663,5 +663,11 @@ Partial Public Class CalibC
     End Sub
 
     Public Delegate Sub LoadReferenceCalibrationEventEventHandler(ByVal finestra As Integer)
+
+    ''' <summary>Save as: the window's calibration to a file chosen in the save dialog, its format by the extension.</summary>
+    Private Sub Savetofileasmenu2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Savetofileasmenu2.Click
+        Dim saved As Boolean
+        App.Calibration.CalibrationGridHelper.SaveCalibrationFile(AppForms.AppRoot.MainForms.MainWindow, myWindowIndex, False, saved)
+    End Sub
 End Class
 End Namespace
