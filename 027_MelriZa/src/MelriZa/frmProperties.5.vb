@@ -760,21 +760,21 @@ Partial Public Class frmProperties
 
                 ' sliderID maps items 0 to 6 onto 1 to 7. If no item matches, it stays 0 and 0 is
                 ' applied to PotSliderID.
-                If EnabledRow(_customControlGrid, 0) Then
-                    testoSelezionato = CStr(_customControlGrid.Rows(0).Cells(_valueColumn).Value)
-                    If testoSelezionato = DirectCast(_customControlGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items(0).ToString Then
+                If EnabledRow(_potGrid, 0) Then
+                    testoSelezionato = CStr(_potGrid.Rows(0).Cells(_valueColumn).Value)
+                    If testoSelezionato = DirectCast(_potGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items(0).ToString Then
                         sliderID = 1
-                    ElseIf testoSelezionato = DirectCast(_customControlGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items(1).ToString Then
+                    ElseIf testoSelezionato = DirectCast(_potGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items(1).ToString Then
                         sliderID = 2
-                    ElseIf testoSelezionato = DirectCast(_customControlGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items(2).ToString Then
+                    ElseIf testoSelezionato = DirectCast(_potGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items(2).ToString Then
                         sliderID = 3
-                    ElseIf testoSelezionato = DirectCast(_customControlGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items(3).ToString Then
+                    ElseIf testoSelezionato = DirectCast(_potGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items(3).ToString Then
                         sliderID = 4
-                    ElseIf testoSelezionato = DirectCast(_customControlGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items(4).ToString Then
+                    ElseIf testoSelezionato = DirectCast(_potGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items(4).ToString Then
                         sliderID = 5
-                    ElseIf testoSelezionato = DirectCast(_customControlGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items(5).ToString Then
+                    ElseIf testoSelezionato = DirectCast(_potGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items(5).ToString Then
                         sliderID = 6
-                    ElseIf testoSelezionato = DirectCast(_customControlGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items(6).ToString Then
+                    ElseIf testoSelezionato = DirectCast(_potGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items(6).ToString Then
                         sliderID = 7
                     End If
                     If FormController.ActiveControl.PotSliderID <> sliderID Then
@@ -786,8 +786,8 @@ Partial Public Class frmProperties
 
                 ' Only the 0 to 1 and 1 to 0 transitions are handled. A stored value other than 0
                 ' or 1 is left as it is, whatever the checkbox says.
-                If EnabledRow(_customControlGrid, 9) Then
-                    If CBool(_customControlGrid.Rows((9)).Cells(_valueColumn).Value) = True Then
+                If EnabledRow(_potGrid, 9) Then
+                    If CBool(_potGrid.Rows((9)).Cells(_valueColumn).Value) = True Then
                         If FormController.ActiveControl.CustomPotSpedDefaultSeDisab = 0 Then
                             FormController.ActiveControl.CustomPotSpedDefaultSeDisab = 1
                             _hasChanges = True
@@ -801,11 +801,11 @@ Partial Public Class frmProperties
                 End If
 
                 ' If neither item matches, orientamento stays 0, the same as item 0.
-                If EnabledRow(_customControlGrid, 1) Then
-                    testoSelezionato = CStr(_customControlGrid.Rows(1).Cells(_valueColumn).Value)
-                    If testoSelezionato = DirectCast(_customControlGrid.Rows(1).Cells(_valueColumn), DataGridViewComboBoxCell).Items(0).ToString Then
+                If EnabledRow(_potGrid, 1) Then
+                    testoSelezionato = CStr(_potGrid.Rows(1).Cells(_valueColumn).Value)
+                    If testoSelezionato = DirectCast(_potGrid.Rows(1).Cells(_valueColumn), DataGridViewComboBoxCell).Items(0).ToString Then
                         orientamento = 0
-                    ElseIf testoSelezionato = DirectCast(_customControlGrid.Rows(1).Cells(_valueColumn), DataGridViewComboBoxCell).Items(1).ToString Then
+                    ElseIf testoSelezionato = DirectCast(_potGrid.Rows(1).Cells(_valueColumn), DataGridViewComboBoxCell).Items(1).ToString Then
                         orientamento = 1
 
                     Else
@@ -831,9 +831,9 @@ Partial Public Class frmProperties
                     FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = FormController.ActiveControl.DtbNByte
                 End If
 
-                If EnabledRow(_customControlGrid, 3) Then
+                If EnabledRow(_potGrid, 3) Then
 
-                    valoreIng = Val((_customControlGrid.Rows(3).Cells(_valueColumn).Value))
+                    valoreIng = Val((_potGrid.Rows(3).Cells(_valueColumn).Value))
                     ' The value typed in row 3 is converted to the device binary form, and that
                     ' result is what gets compared and stored. Val turns non-numeric text into 0,
                     ' so such text is applied as the binary for 0.
@@ -847,10 +847,10 @@ Partial Public Class frmProperties
 
                 End If
 
-                If EnabledRow(_customControlGrid, 5) Then
+                If EnabledRow(_potGrid, 5) Then
 
 
-                    valoreIng = Val((_customControlGrid.Rows(5).Cells(_valueColumn).Value))
+                    valoreIng = Val((_potGrid.Rows(5).Cells(_valueColumn).Value))
                     valoreBin = AppContext.Devices(0).ECTCommObj.Ingtobin_X(valoreIng, FormController.ActiveControl, AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get).ElfOriented)
                     If FormController.ActiveControl.PotLimMaxCustom_NOT_scaled <> valoreBin Then
 
@@ -860,8 +860,8 @@ Partial Public Class frmProperties
 
                 End If
 
-                If EnabledRow(_customControlGrid, 7) Then
-                    valoreIng = Val((_customControlGrid.Rows(7).Cells(_valueColumn).Value))
+                If EnabledRow(_potGrid, 7) Then
+                    valoreIng = Val((_potGrid.Rows(7).Cells(_valueColumn).Value))
                     valoreBin = AppContext.Devices(0).ECTCommObj.Ingtobin_X(valoreIng, FormController.ActiveControl, AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get).ElfOriented)
                     If FormController.ActiveControl.CustomDatoDefaultInBinario_positivo <> valoreBin Then
                         FormController.ActiveControl.CustomDatoDefaultInBinario_positivo = valoreBin
@@ -874,16 +874,16 @@ Partial Public Class frmProperties
                 ' This uses And, so all three EnabledRow calls are always evaluated. _hasChanges
                 ' is never reset in this method, so the refresh also fires when the change came
                 ' from an earlier step or an earlier call, not only from rows 3, 5 or 7.
-                If EnabledRow(_customControlGrid, 3) And EnabledRow(_customControlGrid, 5) And EnabledRow(_customControlGrid, 7) Then
+                If EnabledRow(_potGrid, 3) And EnabledRow(_potGrid, 5) And EnabledRow(_potGrid, 7) Then
                     If _hasChanges Then
                         Visualizza_min_max_default_potenziometro(FormController.ActiveControl)
                     End If
                 End If
 
-                If EnabledRow(_customControlGrid, 11) Then
+                If EnabledRow(_potGrid, 11) Then
 
 
-                    If CBool(_customControlGrid.Rows((11)).Cells(_valueColumn).Value) = True Then
+                    If CBool(_potGrid.Rows((11)).Cells(_valueColumn).Value) = True Then
                         If Not FormController.ActiveControl.StoreToCalibration1Enable Then
                             FormController.ActiveControl.StoreToCalibration1Enable = True
                             _hasChanges = True
@@ -899,37 +899,37 @@ Partial Public Class frmProperties
 
                 ' Row 11 is read above, before row 10 is applied. In the same pass, a ticked row
                 ' 11 can be stored and then cleared again here when map visibility goes off.
-                If EnabledRow(_customControlGrid, 10) Then
-                    If FormController.ActiveControl.StoreMapVisibility <> CBool(_customControlGrid.Rows((10)).Cells(_valueColumn).Value) Then
-                        FormController.ActiveControl.StoreMapVisibility = CBool(_customControlGrid.Rows((10)).Cells(_valueColumn).Value)
+                If EnabledRow(_potGrid, 10) Then
+                    If FormController.ActiveControl.StoreMapVisibility <> CBool(_potGrid.Rows((10)).Cells(_valueColumn).Value) Then
+                        FormController.ActiveControl.StoreMapVisibility = CBool(_potGrid.Rows((10)).Cells(_valueColumn).Value)
                         If FormController.ActiveControl.StoreMapVisibility = False Then 'quindi se è a falso potrei averla modificata
                             ' Turning map visibility off forces the calibration store off and
                             ' writes False back to row 11, so that the next pass does not read a
                             ' stale tick.
                             If FormController.ActiveControl.StoreToCalibration1Enable Then 'DEVO SOLO VERIFICARE CHE SIA CORRETTAMENTE DISABILITATA
                                 FormController.ActiveControl.StoreToCalibration1Enable = False
-                                _customControlGrid.Rows((11)).Cells(_valueColumn).Value = FormController.ActiveControl.StoreToCalibration1Enable
+                                _potGrid.Rows((11)).Cells(_valueColumn).Value = FormController.ActiveControl.StoreToCalibration1Enable
                             End If
                         End If
                         ' Row 11 can only be edited while map visibility is on.
-                        _customControlGrid.Rows((11)).Cells(_valueColumn).ReadOnly = Not FormController.ActiveControl.StoreMapVisibility
+                        _potGrid.Rows((11)).Cells(_valueColumn).ReadOnly = Not FormController.ActiveControl.StoreMapVisibility
                         _hasChanges = True
                     End If
                 End If
 
-                If EnabledRow(_customControlGrid, 12) Then
-                    If FormController.ActiveControl.StoreDescriptorName <> CStr(_customControlGrid.Rows((12)).Cells(_valueColumn).Value) Then
-                        FormController.ActiveControl.StoreDescriptorName = CStr(_customControlGrid.Rows((12)).Cells(_valueColumn).Value)
+                If EnabledRow(_potGrid, 12) Then
+                    If FormController.ActiveControl.StoreDescriptorName <> CStr(_potGrid.Rows((12)).Cells(_valueColumn).Value) Then
+                        FormController.ActiveControl.StoreDescriptorName = CStr(_potGrid.Rows((12)).Cells(_valueColumn).Value)
                         _hasChanges = True
                     End If
                 End If
 
-                If EnabledRow(_customControlGrid, 13) Then
+                If EnabledRow(_potGrid, 13) Then
                     Dim CorrectionTypeATempindex As Integer
                     ' If the cell text matches no item, the index stays 0 and is applied as item
                     ' 0.
-                    For indiceVoce As Integer = 0 To DirectCast(_customControlGrid.Rows((13)).Cells(_valueColumn), DataGridViewComboBoxCell).Items.Count - 1
-                        If CStr(_customControlGrid.Rows((13)).Cells(_valueColumn).Value) = DirectCast(_customControlGrid.Rows((13)).Cells(_valueColumn), DataGridViewComboBoxCell).Items(indiceVoce).ToString Then
+                    For indiceVoce As Integer = 0 To DirectCast(_potGrid.Rows((13)).Cells(_valueColumn), DataGridViewComboBoxCell).Items.Count - 1
+                        If CStr(_potGrid.Rows((13)).Cells(_valueColumn).Value) = DirectCast(_potGrid.Rows((13)).Cells(_valueColumn), DataGridViewComboBoxCell).Items(indiceVoce).ToString Then
                             CorrectionTypeATempindex = indiceVoce
                             Exit For
                         End If

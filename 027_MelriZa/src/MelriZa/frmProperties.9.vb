@@ -27,7 +27,6 @@ Partial Public Class frmProperties
 #Region "definizione variabili"
     Private ColumnDB As Byte
 
-    Private DataGridViewPot As DBDataGridView
 #End Region
 
 #Region "ambiente Talker"
@@ -72,7 +71,7 @@ Partial Public Class frmProperties
                         FormController.ActiveControl.CustomValueBackcolor = MelriZaCommonModule.MarginTop
                         _appearanceGrid.Rows(5).Cells(ColumnDB).Style.BackColor = GetNETColorFromInt(FormController.ActiveControl.CustomValueBackcolor)
                     End If
-                    If Not DataGridViewPot Is Nothing Then
+                    If Not _potGrid Is Nothing Then
                         Dim MinBit_number As Integer
                         ' Bintoing_X needs the variable's byte count, so it is resolved before any
                         ' binary value is converted.
@@ -80,15 +79,15 @@ Partial Public Class frmProperties
                         FormController.ActiveControl.CustomDatoDefaultInBinario_positivo = FormController.ActiveControl.DtbDatoDefaultInBinario_positivo
                         ' This relies on CustomScaling and CustomConversionANDType being set from
                         ' the database above, so this block must stay after those assignments.
-                        DataGridViewPot.Rows(7).Cells(ColumnDB).Value = NUM_to_STRINGA_decimali_significativi(FormController.ActiveControl.CustomScaling.Bintoing_X(FormController.ActiveControl.CustomDatoDefaultInBinario_positivo, MinBit_number, IsSigned(FormController.ActiveControl.CustomConversionANDType)), 10, ".")
+                        _potGrid.Rows(7).Cells(ColumnDB).Value = NUM_to_STRINGA_decimali_significativi(FormController.ActiveControl.CustomScaling.Bintoing_X(FormController.ActiveControl.CustomDatoDefaultInBinario_positivo, MinBit_number, IsSigned(FormController.ActiveControl.CustomConversionANDType)), 10, ".")
                         ' rende le cose con il disabilita come sono salvate su db
                         FormController.ActiveControl.CustomPotSpedDefaultSeDisab = FormController.ActiveControl.DtbPotSpedDefaultSeDisab
                         ' The cell gets a Boolean, True only when the stored value is exactly 1.
-                        DataGridViewPot.Rows(9).Cells(ColumnDB).Value = FormController.ActiveControl.CustomPotSpedDefaultSeDisab = 1
+                        _potGrid.Rows(9).Cells(ColumnDB).Value = FormController.ActiveControl.CustomPotSpedDefaultSeDisab = 1
                         FormController.ActiveControl.Custom_TEXTCONTROL_LimMinimum_ING_scaled = FormController.ActiveControl.DtbLimMinimum_ING_scaled
-                        DataGridViewPot.Rows(3).Cells(ColumnDB).Value = NUM_to_STRINGA_decimali_significativi(FormController.ActiveControl.Custom_TEXTCONTROL_LimMinimum_ING_scaled, 10, ".")
+                        _potGrid.Rows(3).Cells(ColumnDB).Value = NUM_to_STRINGA_decimali_significativi(FormController.ActiveControl.Custom_TEXTCONTROL_LimMinimum_ING_scaled, 10, ".")
                         FormController.ActiveControl.Custom_TEXTCONTROL_LimMaximum_ING_scaled = FormController.ActiveControl.DtbLimMaximum_ING_scaled
-                        DataGridViewPot.Rows(5).Cells(ColumnDB).Value = NUM_to_STRINGA_decimali_significativi(FormController.ActiveControl.Custom_TEXTCONTROL_LimMaximum_ING_scaled, 10, ".")
+                        _potGrid.Rows(5).Cells(ColumnDB).Value = NUM_to_STRINGA_decimali_significativi(FormController.ActiveControl.Custom_TEXTCONTROL_LimMaximum_ING_scaled, 10, ".")
                     End If
                     ' The potentiometer grid and the limits grid can both be present, and each
                     ' receives the same database limits.
@@ -134,8 +133,8 @@ Partial Public Class frmProperties
     End Sub
     Public Sub Visualizza_min_max_default_potenziometro(ByRef Locale As TalvaLor.CtrlWinClass)
 
-        DataGridViewPot.Rows(2).Cells(ColumnDB).Value = NUM_to_STRINGA_decimali_significativi(Locale.DtbLimMinimum_ING_scaled, 10, ".")
-        DataGridViewPot.Rows(4).Cells(ColumnDB).Value = NUM_to_STRINGA_decimali_significativi(Locale.DtbLimMaximum_ING_scaled, 10, ".")
+        _potGrid.Rows(2).Cells(ColumnDB).Value = NUM_to_STRINGA_decimali_significativi(Locale.DtbLimMinimum_ING_scaled, 10, ".")
+        _potGrid.Rows(4).Cells(ColumnDB).Value = NUM_to_STRINGA_decimali_significativi(Locale.DtbLimMaximum_ING_scaled, 10, ".")
 
         Dim MinBit_number As Integer
         MinBit_number = AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(Locale, AppContext.Devices(0).ECTCommObj.DevIDVAR(Locale.DbMisBasePuro_get()).ElfOriented)
@@ -167,8 +166,8 @@ Partial Public Class frmProperties
 
         ' The row headers show the structural bounds in parentheses next to their labels, while
         ' the cells show the custom limits.
-        DataGridViewPot.Rows(3).HeaderCell.Value = Trim(AppContext.M_GetString("frmProp", "TEXT36", Nothing)) & " (" & qmino & ")"
-        DataGridViewPot.Rows(5).HeaderCell.Value = Trim(AppContext.M_GetString("frmProp", "TEXT37", Nothing)) & " (" & qmaxo & ")"
+        _potGrid.Rows(3).HeaderCell.Value = Trim(AppContext.M_GetString("frmProp", "TEXT36", Nothing)) & " (" & qmino & ")"
+        _potGrid.Rows(5).HeaderCell.Value = Trim(AppContext.M_GetString("frmProp", "TEXT37", Nothing)) & " (" & qmaxo & ")"
         Dim lmin, lmax As Double
         lmin = (Locale.CustomScaling.Bintoing_X(Locale.PotLimMinCustom_NOT_scaled, MinBit_number, IsSigned(Locale.CustomConversionANDType)))
         lmax = Locale.CustomScaling.Bintoing_X(Locale.PotLimMaxCustom_NOT_scaled, MinBit_number, IsSigned(Locale.CustomConversionANDType))
@@ -197,14 +196,14 @@ Partial Public Class frmProperties
             [Default] = lmax
             Locale.CustomDatoDefaultInBinario_positivo = Locale.CustomScaling.Ingtobin_X(ForcePositive([Default], MinBit_number, IsSigned(Locale.CustomConversionANDType)), MinBit_number, IsSigned(Locale.CustomConversionANDType), False)
         End If
-        DataGridViewPot.Rows(3).Cells(ColumnDB).Value = NUM_to_STRINGA_decimali_significativi(dmin2, 10, ".")                    ' riga Min. String
-        DataGridViewPot.Rows(5).Cells(ColumnDB).Value = NUM_to_STRINGA_decimali_significativi(dmax2, 10, ".")                    ' riga Max. String
+        _potGrid.Rows(3).Cells(ColumnDB).Value = NUM_to_STRINGA_decimali_significativi(dmin2, 10, ".")                    ' riga Min. String
+        _potGrid.Rows(5).Cells(ColumnDB).Value = NUM_to_STRINGA_decimali_significativi(dmax2, 10, ".")                    ' riga Max. String
 
         ' Row 6 shows the database default under the database conversion type, and row 7 shows the
         ' custom default under the custom type, so the two rows can differ for the same binary
         ' value.
-        DataGridViewPot.Rows(6).Cells(ColumnDB).Value = NUM_to_STRINGA_decimali_significativi(Locale.CustomScaling.Bintoing_X(Locale.DtbDatoDefaultInBinario_positivo, MinBit_number, IsSigned(Locale.DtbConversionANDType)), 10, ".")
-        DataGridViewPot.Rows(7).Cells(ColumnDB).Value = NUM_to_STRINGA_decimali_significativi(Locale.CustomScaling.Bintoing_X(Locale.CustomDatoDefaultInBinario_positivo, MinBit_number, IsSigned(Locale.CustomConversionANDType)), 10, ".")
+        _potGrid.Rows(6).Cells(ColumnDB).Value = NUM_to_STRINGA_decimali_significativi(Locale.CustomScaling.Bintoing_X(Locale.DtbDatoDefaultInBinario_positivo, MinBit_number, IsSigned(Locale.DtbConversionANDType)), 10, ".")
+        _potGrid.Rows(7).Cells(ColumnDB).Value = NUM_to_STRINGA_decimali_significativi(Locale.CustomScaling.Bintoing_X(Locale.CustomDatoDefaultInBinario_positivo, MinBit_number, IsSigned(Locale.CustomConversionANDType)), 10, ".")
 
     End Sub
 
