@@ -38,6 +38,23 @@ Partial Public Module MessageModule
             Return ShowMessage(owner, ApplicationMenu, CommonMenu, Lingua, Style, ID, Arg)
         End Function
 
+        ''' <summary>
+        ''' Bytes of one value of a device-table calibration row, by its Type code (1 byte for the
+        ''' byte curves and maps, 2 for the word ones, NbyteSingleValue for a single value, else 0).
+        ''' </summary>
+        Public Shared Function GetDataSize(ByVal Riga As DataRow) As Integer
+            Select Case CInt(Riga!Type)
+                Case 2, 3, 6, 7, 8, 60, 62, 63, 67, 68, 72, 73
+                    Return 1
+                Case 4, 5, 61, 64, 65, 74, 75
+                    Return 2
+                Case 1
+                    Return CInt(Riga!NbyteSingleValue)
+                Case Else
+                    Return 0
+            End Select
+        End Function
+
     End Class
 
 End Module

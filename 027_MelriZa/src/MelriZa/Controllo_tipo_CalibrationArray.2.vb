@@ -271,7 +271,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 'byte totali per array
                 ThresholdHigh = CInt(.Item("NByte"))
                 'num bytes per var array
-                RefreshInterval = DialogService.MessageBoxHelper.GetVariableSize(tabella_array_valori_Drow)
+                RefreshInterval = DialogService.MessageBoxHelper.GetDataSize(tabella_array_valori_Drow)
                 'tipologia dati array
                 IsAutoScroll = CBool(.Item("Signed"))
 
@@ -289,7 +289,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                         'byte totali per BP1
                         ScrollOffset = CInt(tabella_array_BP1_Drow.Item("NByte"))
                         'num byte per 1 BP
-                        SplitterDistance = DialogService.MessageBoxHelper.GetVariableSize(tabella_array_BP1_Drow)
+                        SplitterDistance = DialogService.MessageBoxHelper.GetDataSize(tabella_array_BP1_Drow)
                         'tipologia dati BP1
                         IsHighlighted = CBool(tabella_array_BP1_Drow.Item("Signed"))
 
@@ -298,7 +298,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                         'byte totali per BP2
                         MarkerCount = CInt(tabella_array_BP2_Drow.Item("NByte"))
                         'num byte per BP
-                        CursorColumn = DialogService.MessageBoxHelper.GetVariableSize(tabella_array_BP2_Drow)
+                        CursorColumn = DialogService.MessageBoxHelper.GetDataSize(tabella_array_BP2_Drow)
                         'tipologia dati BP2
                         IsCursorVisible = CBool(tabella_array_BP2_Drow.Item("Signed"))
                     End If
@@ -313,7 +313,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                         'byte totali per BP1
                         ScrollOffset = CInt(tabella_array_BP1_Drow.Item("NByte"))
                         'num byte per 1 BP
-                        SplitterDistance = DialogService.MessageBoxHelper.GetVariableSize(tabella_array_BP1_Drow)
+                        SplitterDistance = DialogService.MessageBoxHelper.GetDataSize(tabella_array_BP1_Drow)
                         'tipologia dati BP1
                         IsHighlighted = CBool(tabella_array_BP1_Drow.Item("Signed"))
                     End If
@@ -370,7 +370,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                         If Not FormStates(_currentIndex).VirtualBP Then
                             ' The byte offset is the index times the first-axis element size. With
                             ' 2-byte elements, k = 3 starts at byte 6.
-                            ApplicationRuntime.PollingModule.TryDecodeBytes(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).LSBMSB, DialogService.MessageBoxHelper.GetVariableSize(FormStates(_currentIndex).CalibrationArrayElementBp1DataRow), k * DialogService.MessageBoxHelper.GetVariableSize(FormStates(_currentIndex).CalibrationArrayElementBp1DataRow), s, Tabella_array_bp1)
+                            ApplicationRuntime.PollingModule.TryDecodeBytes(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).LSBMSB, DialogService.MessageBoxHelper.GetDataSize(FormStates(_currentIndex).CalibrationArrayElementBp1DataRow), k * DialogService.MessageBoxHelper.GetDataSize(FormStates(_currentIndex).CalibrationArrayElementBp1DataRow), s, Tabella_array_bp1)
                             x = vbpo_Scaling1.Bintoing_X(s, SplitterDistance, IsHighlighted)
                         Else
                             ' Virtual breakpoints are simply numbered from 1.
@@ -401,7 +401,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                         For k = 0 To ViewportWidth - 1 Step 1
 
                             If Not FormStates(_currentIndex).VirtualBP Then
-                                ApplicationRuntime.PollingModule.TryDecodeBytes(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).LSBMSB, DialogService.MessageBoxHelper.GetVariableSize(FormStates(_currentIndex).CalibrationArrayElementBp2DataRow), (riga_bp1 + k) * DialogService.MessageBoxHelper.GetVariableSize(FormStates(_currentIndex).CalibrationArrayElementBp2DataRow), s, Tabella_array_bp2)
+                                ApplicationRuntime.PollingModule.TryDecodeBytes(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).LSBMSB, DialogService.MessageBoxHelper.GetDataSize(FormStates(_currentIndex).CalibrationArrayElementBp2DataRow), (riga_bp1 + k) * DialogService.MessageBoxHelper.GetDataSize(FormStates(_currentIndex).CalibrationArrayElementBp2DataRow), s, Tabella_array_bp2)
                                 x = vbpo_Scaling2.Bintoing_X(s, CursorColumn, IsCursorVisible)
                             Else
                                 x = k + 1
@@ -489,7 +489,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                         posizione = riga_bp1
                         posizione = posizione + ((k - 1) * num_BP_2_step)
                         posizione = posizione + (j - 1)
-                        ApplicationRuntime.PollingModule.TryDecodeBytes(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).LSBMSB, DialogService.MessageBoxHelper.GetVariableSize(tabella_array_valori_Drow), posizione * DialogService.MessageBoxHelper.GetVariableSize(tabella_array_valori_Drow), s, Tabella_array_valori)
+                        ApplicationRuntime.PollingModule.TryDecodeBytes(AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).LSBMSB, DialogService.MessageBoxHelper.GetDataSize(tabella_array_valori_Drow), posizione * DialogService.MessageBoxHelper.GetDataSize(tabella_array_valori_Drow), s, Tabella_array_valori)
                         x = gestore_scaling_tabV.Bintoing_X(s, RefreshInterval, IsAutoScroll)
                         UpdateCalibrationCell(k, j, x)
 

@@ -582,7 +582,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
         ' Two-byte breakpoints use the word path. Anything else goes through CByte, which throws
         ' OverflowException for an index outside 0 to 255.
-        If DialogService.MessageBoxHelper.GetBPsTypeBytes(tmp_calibration_array_element_row) = 2 Then
+        If DialogService.MessageBoxHelper.GetDataSize(tmp_calibration_array_element_row) = 2 Then
             Dim col_word_index As Integer = current_col_index
             ComputeWordSegmentPercent(tmp_calibration_array_element_row, scale_converter, col_word_index, current_new_valuedbl)
         Else
@@ -600,17 +600,17 @@ Partial Public Class Controllo_tipo_CalibrationArray
         ' At the top index 255 there is no next breakpoint, so the step is taken from 254 to 255
         ' instead.
         If current_col_index < &HFF Then
-            col_value_decrease = Val(FORMATTA_VALORE(scale_converter.Bintoing_X(current_col_index, DialogService.MessageBoxHelper.GetBPsTypeBytes(tmp_calibration_array_element_row), CBool(tmp_calibration_array_element_row("Signed"))), CStr(tmp_calibration_array_element_row("Var_Format"))))
-            col_value_increase = Val(FORMATTA_VALORE(scale_converter.Bintoing_X(CByte(current_col_index + 1), DialogService.MessageBoxHelper.GetBPsTypeBytes(tmp_calibration_array_element_row), CBool(tmp_calibration_array_element_row("Signed"))), CStr(tmp_calibration_array_element_row("Var_Format"))))
+            col_value_decrease = Val(FORMATTA_VALORE(scale_converter.Bintoing_X(current_col_index, DialogService.MessageBoxHelper.GetDataSize(tmp_calibration_array_element_row), CBool(tmp_calibration_array_element_row("Signed"))), CStr(tmp_calibration_array_element_row("Var_Format"))))
+            col_value_increase = Val(FORMATTA_VALORE(scale_converter.Bintoing_X(CByte(current_col_index + 1), DialogService.MessageBoxHelper.GetDataSize(tmp_calibration_array_element_row), CBool(tmp_calibration_array_element_row("Signed"))), CStr(tmp_calibration_array_element_row("Var_Format"))))
         Else
-            col_value_decrease = Val(FORMATTA_VALORE(scale_converter.Bintoing_X(CByte(current_col_index - 1), DialogService.MessageBoxHelper.GetBPsTypeBytes(tmp_calibration_array_element_row), CBool(tmp_calibration_array_element_row("Signed"))), CStr(tmp_calibration_array_element_row("Var_Format"))))
-            col_value_increase = Val(FORMATTA_VALORE(scale_converter.Bintoing_X(current_col_index, DialogService.MessageBoxHelper.GetBPsTypeBytes(tmp_calibration_array_element_row), CBool(tmp_calibration_array_element_row("Signed"))), CStr(tmp_calibration_array_element_row("Var_Format"))))
+            col_value_decrease = Val(FORMATTA_VALORE(scale_converter.Bintoing_X(CByte(current_col_index - 1), DialogService.MessageBoxHelper.GetDataSize(tmp_calibration_array_element_row), CBool(tmp_calibration_array_element_row("Signed"))), CStr(tmp_calibration_array_element_row("Var_Format"))))
+            col_value_increase = Val(FORMATTA_VALORE(scale_converter.Bintoing_X(current_col_index, DialogService.MessageBoxHelper.GetDataSize(tmp_calibration_array_element_row), CBool(tmp_calibration_array_element_row("Signed"))), CStr(tmp_calibration_array_element_row("Var_Format"))))
         End If
 
         Dim col_value_distance As Double = col_value_increase - col_value_decrease
 
         Dim col_value_value As Double
-        col_value_value = Val(FORMATTA_VALORE(scale_converter.Bintoing_X(current_col_index, DialogService.MessageBoxHelper.GetBPsTypeBytes(tmp_calibration_array_element_row), CBool(tmp_calibration_array_element_row("Signed"))), CStr(tmp_calibration_array_element_row("Var_Format"))))
+        col_value_value = Val(FORMATTA_VALORE(scale_converter.Bintoing_X(current_col_index, DialogService.MessageBoxHelper.GetDataSize(tmp_calibration_array_element_row), CBool(tmp_calibration_array_element_row("Signed"))), CStr(tmp_calibration_array_element_row("Var_Format"))))
 
         ' Percent step = distance / (value / 100). Worked example: value 20 and next 25 give 5 /
         ' 0.2 = 25. A zero value yields 0 instead of dividing by zero.
@@ -629,19 +629,19 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
         ' At the top index 65535 the step is taken from 65534 to 65535, as in the byte case.
         If current_col_index < &HFFFF Then
-            col_value_decrease = Val(FORMATTA_VALORE(scale_converter.Bintoing_X(CULng(current_col_index), DialogService.MessageBoxHelper.GetBPsTypeBytes(tmp_calibration_array_element_row), CBool(tmp_calibration_array_element_row("Signed"))), CStr(tmp_calibration_array_element_row("Var_Format"))))
-            col_value_increase = Val(FORMATTA_VALORE(scale_converter.Bintoing_X(CULng(current_col_index + 1), DialogService.MessageBoxHelper.GetBPsTypeBytes(tmp_calibration_array_element_row), CBool(tmp_calibration_array_element_row("Signed"))), CStr(tmp_calibration_array_element_row("Var_Format"))))
+            col_value_decrease = Val(FORMATTA_VALORE(scale_converter.Bintoing_X(CULng(current_col_index), DialogService.MessageBoxHelper.GetDataSize(tmp_calibration_array_element_row), CBool(tmp_calibration_array_element_row("Signed"))), CStr(tmp_calibration_array_element_row("Var_Format"))))
+            col_value_increase = Val(FORMATTA_VALORE(scale_converter.Bintoing_X(CULng(current_col_index + 1), DialogService.MessageBoxHelper.GetDataSize(tmp_calibration_array_element_row), CBool(tmp_calibration_array_element_row("Signed"))), CStr(tmp_calibration_array_element_row("Var_Format"))))
         Else
 
-            col_value_decrease = Val(FORMATTA_VALORE(scale_converter.Bintoing_X(CULng(current_col_index - 1), DialogService.MessageBoxHelper.GetBPsTypeBytes(tmp_calibration_array_element_row), CBool(tmp_calibration_array_element_row("Signed"))), CStr(tmp_calibration_array_element_row("Var_Format"))))
-            col_value_increase = Val(FORMATTA_VALORE(scale_converter.Bintoing_X(CULng(current_col_index), DialogService.MessageBoxHelper.GetBPsTypeBytes(tmp_calibration_array_element_row), CBool(tmp_calibration_array_element_row("Signed"))), CStr(tmp_calibration_array_element_row("Var_Format"))))
+            col_value_decrease = Val(FORMATTA_VALORE(scale_converter.Bintoing_X(CULng(current_col_index - 1), DialogService.MessageBoxHelper.GetDataSize(tmp_calibration_array_element_row), CBool(tmp_calibration_array_element_row("Signed"))), CStr(tmp_calibration_array_element_row("Var_Format"))))
+            col_value_increase = Val(FORMATTA_VALORE(scale_converter.Bintoing_X(CULng(current_col_index), DialogService.MessageBoxHelper.GetDataSize(tmp_calibration_array_element_row), CBool(tmp_calibration_array_element_row("Signed"))), CStr(tmp_calibration_array_element_row("Var_Format"))))
 
         End If
 
         Dim col_value_distance As Double = col_value_increase - col_value_decrease
 
         Dim col_value_value As Double
-        col_value_value = Val(FORMATTA_VALORE(scale_converter.Bintoing_X(CULng(current_col_index), DialogService.MessageBoxHelper.GetBPsTypeBytes(tmp_calibration_array_element_row), CBool(tmp_calibration_array_element_row("Signed"))), CStr(tmp_calibration_array_element_row("Var_Format"))))
+        col_value_value = Val(FORMATTA_VALORE(scale_converter.Bintoing_X(CULng(current_col_index), DialogService.MessageBoxHelper.GetDataSize(tmp_calibration_array_element_row), CBool(tmp_calibration_array_element_row("Signed"))), CStr(tmp_calibration_array_element_row("Var_Format"))))
 
         If col_value_value = 0 Then
             current_new_valuedbl = 0
