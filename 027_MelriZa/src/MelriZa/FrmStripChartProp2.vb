@@ -91,11 +91,11 @@ Public Class FrmStripChartProp2
         Dim CW As CtrlWinClass
 
         ' Colonne variabili
-        For n = 1 To UBound(MelriZaCommonModule.ItemControllers(NumTask).ScreenHelper.Collegati)
+        For n = 1 To UBound(MelriZaCommonModule.ItemControllers(NumTask).ChartPane._channelIds)
             ' Collegati is read from index 1, so slot 0 is never listed. n is stored in the hidden
             ' index column and later used to index Collegati again, so grid order and Collegati
             ' order must match.
-            k = MelriZaCommonModule.ItemControllers(NumTask).ScreenHelper.Collegati(n)
+            k = MelriZaCommonModule.ItemControllers(NumTask).ChartPane._channelIds(n)
             CW = CalibrationTools.FindControlById(NumTask, k, NotUsed)
 
             ' Trim(Str(n)) drops the leading space that Str gives positive numbers: Str(3) is " 3"
@@ -103,7 +103,7 @@ Public Class FrmStripChartProp2
             ' DbMisCompleto_get, without folder or extension.
             Dim a As Integer = ElementiGrid.Rows.Add( _
                                     Trim(Str(n)), _
-                                    MelriZaCommonModule.ItemControllers(NumTask).ScreenHelper.PseudoVarName(CW), _
+                                    MelriZaCommonModule.ItemControllers(NumTask).ChartPane.GetChannelTitle(CW), _
                                     CW.CustomDescription, _
                                     System.IO.Path.GetFileNameWithoutExtension(CW.DbMisCompleto_get), _
                                     CW.AlignToDB, _
@@ -177,8 +177,8 @@ Public Class FrmStripChartProp2
         Dim CW As CtrlWinClass
         Dim gr As GridRow
         ' Colonne variabili
-        For n = 1 To UBound(MelriZaCommonModule.ItemControllers(NumTask).ScreenHelper.Collegati)
-            k = MelriZaCommonModule.ItemControllers(NumTask).ScreenHelper.Collegati(n)
+        For n = 1 To UBound(MelriZaCommonModule.ItemControllers(NumTask).ChartPane._channelIds)
+            k = MelriZaCommonModule.ItemControllers(NumTask).ChartPane._channelIds(n)
             CW = CalibrationTools.FindControlById(NumTask, k, NotUsed)
 
             gr = ElementSuperGrid.PrimaryGrid.NewRow
@@ -186,7 +186,7 @@ Public Class FrmStripChartProp2
             ' Same 1-based index as in ElementiGrid; every SuperGrid handler maps it back through
             ' Collegati.
             gr.Cells("IndiceBase1ChartListCS").Value = Trim(Str(n))
-            gr.Cells("NameCS").Value = MelriZaCommonModule.ItemControllers(NumTask).ScreenHelper.PseudoVarName(CW)
+            gr.Cells("NameCS").Value = MelriZaCommonModule.ItemControllers(NumTask).ChartPane.GetChannelTitle(CW)
             gr.Cells("DescCS").Value = CW.CustomDescription
             gr.Cells("DeviceCS").Value = System.IO.Path.GetFileNameWithoutExtension(CW.DbMisCompleto_get)
             gr.Cells("AlignCS").Value = CW.AlignToDB
@@ -275,7 +275,7 @@ Public Class FrmStripChartProp2
                 Dim NumTask As Integer = CalibrationTools.GetActiveWindowIndex()
                 If NumTask >= 0 Then
                     Call CalibrationTools.RenumberControlsOrder(NumTask)
-                    MelriZaCommonModule.ItemControllers(NumTask).ScreenHelper.AddStripChartAndSuperGridVariables()
+                    MelriZaCommonModule.ItemControllers(NumTask).ChartPane.BuildChannelList()
                     LoadRows()
                 End If
                 Me.Enabled = True
@@ -294,7 +294,7 @@ Public Class FrmStripChartProp2
 
     Private Sub ShowColorPicker(row As Integer)
         Dim NumTask As Integer = CalibrationTools.GetActiveWindowIndex()
-        Dim kr As Integer = MelriZaCommonModule.ItemControllers(NumTask).ScreenHelper.Collegati(row)
+        Dim kr As Integer = MelriZaCommonModule.ItemControllers(NumTask).ChartPane._channelIds(row)
         Dim NotUsed As Boolean
         Dim CW As CtrlWinClass = CalibrationTools.FindControlById(NumTask, kr, NotUsed)
         If row < 1 Then Exit Sub
@@ -312,7 +312,7 @@ Public Class FrmStripChartProp2
             CW.GraphColor = GetIntColorFromNET(ColoreCMD.Color)
             ' row is 1-based; the matching grid row is row - 1.
             ElementiGrid.Rows(row - 1).Cells("ColourC").Style.BackColor = ColoreCMD.Color
-            MelriZaCommonModule.ItemControllers(NumTask).SetTriggers(True)
+            MelriZaCommonModule.ItemControllers(NumTask).Modified = True
         End If
     End Sub
     ''' <summary>
@@ -321,13 +321,13 @@ Public Class FrmStripChartProp2
     ''' </summary>
     Private Sub MODIFY_StripChart_COLOR_FROM_GRID_dgv1(row As Integer, color1 As Color)
         Dim NumTask As Integer = CalibrationTools.GetActiveWindowIndex()
-        Dim kr As Integer = MelriZaCommonModule.ItemControllers(NumTask).ScreenHelper.Collegati(row)
+        Dim kr As Integer = MelriZaCommonModule.ItemControllers(NumTask).ChartPane._channelIds(row)
         Dim NotUsed As Boolean
         Dim CW As CtrlWinClass = CalibrationTools.FindControlById(NumTask, kr, NotUsed)
         If row < 1 Then Exit Sub
         If CW.GraphColor <> GetIntColorFromNET(color1) Then
             CW.GraphColor = GetIntColorFromNET(color1)
-            MelriZaCommonModule.ItemControllers(NumTask).SetTriggers(True)
+            MelriZaCommonModule.ItemControllers(NumTask).Modified = True
         End If
     End Sub
     Private Sub ElementiGrid_CellClick(sender As Object, e As DataGridViewCellEventArgs) Handles ElementiGrid.CellClick
@@ -344,7 +344,7 @@ Public Class FrmStripChartProp2
                 Dim row As Integer = CInt(ElementiGrid.Rows(e.RowIndex).Cells("IndiceBase1ChartList").Value)
 
                 Dim NumTask As Integer = CalibrationTools.GetActiveWindowIndex()
-                Dim kr As Integer = MelriZaCommonModule.ItemControllers(NumTask).ScreenHelper.Collegati(row)
+                Dim kr As Integer = MelriZaCommonModule.ItemControllers(NumTask).ChartPane._channelIds(row)
                 Dim NotUsed As Boolean
                 Dim CW As CtrlWinClass = CalibrationTools.FindControlById(NumTask, kr, NotUsed)
 
@@ -390,7 +390,7 @@ Public Class FrmStripChartProp2
         End Try
 
         Dim row As Integer = CInt(ElementiGrid.Rows(e.RowIndex).Cells("IndiceBase1ChartList").Value)
-        Dim kr As Integer = MelriZaCommonModule.ItemControllers(NumTask).ScreenHelper.Collegati(row)
+        Dim kr As Integer = MelriZaCommonModule.ItemControllers(NumTask).ChartPane._channelIds(row)
         Dim NotUsed As Boolean
         Dim CW As CtrlWinClass = CalibrationTools.FindControlById(NumTask, kr, NotUsed)
 
@@ -404,7 +404,7 @@ Public Class FrmStripChartProp2
                 If wmin < wmax Then
                     If CW.Custom_TEXTCONTROL_LimMinimum_ING_scaled <> wmin Then
                         CW.Custom_TEXTCONTROL_LimMinimum_ING_scaled = wmin
-                        MelriZaCommonModule.ItemControllers(NumTask).SetTriggers(True)
+                        MelriZaCommonModule.ItemControllers(NumTask).Modified = True
                     End If
                 End If
                 ElementiGrid.Rows(e.RowIndex).Cells("MinimumC").Value = CalneZa.StringModule.NUM_to_STRINGA_formato(CW.Custom_TEXTCONTROL_LimMinimum_ING_scaled, CW.CustomFormat)
@@ -412,7 +412,7 @@ Public Class FrmStripChartProp2
                 If wmin < wmax Then
                     If CW.Custom_TEXTCONTROL_LimMaximum_ING_scaled <> wmax Then
                         CW.Custom_TEXTCONTROL_LimMaximum_ING_scaled = wmax
-                        MelriZaCommonModule.ItemControllers(NumTask).SetTriggers(True)
+                        MelriZaCommonModule.ItemControllers(NumTask).Modified = True
                     End If
                 End If
                 ElementiGrid.Rows(e.RowIndex).Cells("MaximumC").Value = CalneZa.StringModule.NUM_to_STRINGA_formato(CW.Custom_TEXTCONTROL_LimMaximum_ING_scaled, CW.CustomFormat)
@@ -429,14 +429,14 @@ Public Class FrmStripChartProp2
         If Not CanLoad Then Exit Sub
         Dim NumTask As Integer = CalibrationTools.GetActiveWindowIndex()
         Dim row As Integer = CInt(ElementiGrid.Rows(e.RowIndex).Cells("IndiceBase1ChartList").Value)
-        Dim kr As Integer = MelriZaCommonModule.ItemControllers(NumTask).ScreenHelper.Collegati(row)
+        Dim kr As Integer = MelriZaCommonModule.ItemControllers(NumTask).ChartPane._channelIds(row)
         Dim NotUsed As Boolean
         Dim CW As CtrlWinClass = CalibrationTools.FindControlById(NumTask, kr, NotUsed)
         Select Case e.ColumnIndex
             Case ElementiGrid.Columns("AlignC").Index
                 If CW.AlignToDB <> CBool(ElementiGrid.Rows(e.RowIndex).Cells("AlignC").Value) Then
                     CW.AlignToDB = CBool(ElementiGrid.Rows(e.RowIndex).Cells("AlignC").Value)
-                    MelriZaCommonModule.ItemControllers(NumTask).SetTriggers(True)
+                    MelriZaCommonModule.ItemControllers(NumTask).Modified = True
                     ' Ticking copies the database limits into the control and locks the limit
                     ' cells. Unticking only unlocks them and keeps the database values as the
                     ' custom limits.
@@ -459,22 +459,22 @@ Public Class FrmStripChartProp2
             Case ElementiGrid.Columns("LeftaxisC").Index
                 If CW.LeftAxisIsVisible <> CBool(ElementiGrid.Rows(e.RowIndex).Cells("LeftaxisC").Value) Then
                     CW.LeftAxisIsVisible = CBool(ElementiGrid.Rows(e.RowIndex).Cells("LeftaxisC").Value)
-                    MelriZaCommonModule.ItemControllers(NumTask).SetTriggers(True)
+                    MelriZaCommonModule.ItemControllers(NumTask).Modified = True
                 End If
             Case ElementiGrid.Columns("RightaxisC").Index
                 If CW.RightAxisIsVisible <> CBool(ElementiGrid.Rows(e.RowIndex).Cells("RightaxisC").Value) Then
                     CW.RightAxisIsVisible = CBool(ElementiGrid.Rows(e.RowIndex).Cells("RightaxisC").Value)
-                    MelriZaCommonModule.ItemControllers(NumTask).SetTriggers(True)
+                    MelriZaCommonModule.ItemControllers(NumTask).Modified = True
                 End If
             Case ElementiGrid.Columns("AutomaticAxisMinimumValue").Index
                 If CW.GraphAutomaticMinimum <> CBool(ElementiGrid.Rows(e.RowIndex).Cells("AutomaticAxisMinimumValue").Value) Then
                     CW.GraphAutomaticMinimum = CBool(ElementiGrid.Rows(e.RowIndex).Cells("AutomaticAxisMinimumValue").Value)
-                    MelriZaCommonModule.ItemControllers(NumTask).SetTriggers(True)
+                    MelriZaCommonModule.ItemControllers(NumTask).Modified = True
                 End If
             Case ElementiGrid.Columns("AutomaticAxisMaximumValue").Index
                 If CW.GraphAutomaticMaximum <> CBool(ElementiGrid.Rows(e.RowIndex).Cells("AutomaticAxisMaximumValue").Value) Then
                     CW.GraphAutomaticMaximum = CBool(ElementiGrid.Rows(e.RowIndex).Cells("AutomaticAxisMaximumValue").Value)
-                    MelriZaCommonModule.ItemControllers(NumTask).SetTriggers(True)
+                    MelriZaCommonModule.ItemControllers(NumTask).Modified = True
                 End If
             Case Else
         End Select
@@ -545,7 +545,7 @@ Public Class FrmStripChartProp2
         Dim ll As New List(Of String)
 
         For Each row In ElementiGrid.SelectedRows
-            kr = MelriZaCommonModule.ItemControllers(NumTask).ScreenHelper.Collegati(row.Index + 1)
+            kr = MelriZaCommonModule.ItemControllers(NumTask).ChartPane._channelIds(row.Index + 1)
             CW = CalibrationTools.FindControlById(NumTask, kr, NotUsed)
             ll.Add(CW.MyKeyInCollection)
         Next
@@ -585,7 +585,7 @@ Public Class FrmStripChartProp2
 
         Dim gr As DevComponents.DotNetBar.SuperGrid.GridRow = CType(CType(sender, SuperGridControl).PrimaryGrid.Rows(e.GridCell.RowIndex), GridRow)
         Dim row As Integer = CInt(gr.Cells("IndiceBase1ChartListCS").Value)
-        Dim kr As Integer = MelriZaCommonModule.ItemControllers(NumTask).ScreenHelper.Collegati(row)
+        Dim kr As Integer = MelriZaCommonModule.ItemControllers(NumTask).ChartPane._channelIds(row)
         Dim NotUsed As Boolean
         Dim CW As CtrlWinClass = CalibrationTools.FindControlById(NumTask, kr, NotUsed)
 
@@ -595,7 +595,7 @@ Public Class FrmStripChartProp2
             Case CType(sender, SuperGridControl).PrimaryGrid.Columns("AlignCS").ColumnIndex
                 If CW.AlignToDB <> CBool(gr.Cells("AlignCS").Value) Then
                     CW.AlignToDB = CBool(gr.Cells("AlignCS").Value)
-                    MelriZaCommonModule.ItemControllers(NumTask).SetTriggers(True)
+                    MelriZaCommonModule.ItemControllers(NumTask).Modified = True
                     If CW.AlignToDB Then
                         CW.Custom_TEXTCONTROL_LimMinimum_ING_scaled = CW.DtbLimMinimum_ING_scaled
                         CW.Custom_TEXTCONTROL_LimMaximum_ING_scaled = CW.DtbLimMaximum_ING_scaled
@@ -615,22 +615,22 @@ Public Class FrmStripChartProp2
             Case CType(sender, SuperGridControl).PrimaryGrid.Columns("LeftaxisCS").ColumnIndex
                 If CW.LeftAxisIsVisible <> CBool(gr.Cells("LeftaxisCS").Value) Then
                     CW.LeftAxisIsVisible = CBool(gr.Cells("LeftaxisCS").Value)
-                    MelriZaCommonModule.ItemControllers(NumTask).SetTriggers(True)
+                    MelriZaCommonModule.ItemControllers(NumTask).Modified = True
                 End If
             Case CType(sender, SuperGridControl).PrimaryGrid.Columns("RightaxisCS").ColumnIndex
                 If CW.RightAxisIsVisible <> CBool(gr.Cells("RightaxisCS").Value) Then
                     CW.RightAxisIsVisible = CBool(gr.Cells("RightaxisCS").Value)
-                    MelriZaCommonModule.ItemControllers(NumTask).SetTriggers(True)
+                    MelriZaCommonModule.ItemControllers(NumTask).Modified = True
                 End If
             Case CType(sender, SuperGridControl).PrimaryGrid.Columns("AutomaticAxisMinimumValueCS").ColumnIndex
                 If CW.GraphAutomaticMinimum <> CBool(gr.Cells("AutomaticAxisMinimumValueCS").Value) Then
                     CW.GraphAutomaticMinimum = CBool(gr.Cells("AutomaticAxisMinimumValueCS").Value)
-                    MelriZaCommonModule.ItemControllers(NumTask).SetTriggers(True)
+                    MelriZaCommonModule.ItemControllers(NumTask).Modified = True
                 End If
             Case CType(sender, SuperGridControl).PrimaryGrid.Columns("AutomaticAxisMaximumValueCS").ColumnIndex
                 If CW.GraphAutomaticMaximum <> CBool(gr.Cells("AutomaticAxisMaximumValueCS").Value) Then
                     CW.GraphAutomaticMaximum = CBool(gr.Cells("AutomaticAxisMaximumValueCS").Value)
-                    MelriZaCommonModule.ItemControllers(NumTask).SetTriggers(True)
+                    MelriZaCommonModule.ItemControllers(NumTask).Modified = True
                 End If
             Case CType(sender, SuperGridControl).PrimaryGrid.Columns("MinimumCS").ColumnIndex
                 Try
@@ -646,7 +646,7 @@ Public Class FrmStripChartProp2
                 If wmin < wmax Then
                     If CW.Custom_TEXTCONTROL_LimMinimum_ING_scaled <> wmin Then
                         CW.Custom_TEXTCONTROL_LimMinimum_ING_scaled = wmin
-                        MelriZaCommonModule.ItemControllers(NumTask).SetTriggers(True)
+                        MelriZaCommonModule.ItemControllers(NumTask).Modified = True
                     End If
                 End If
                 gr.Cells("MinimumCS").Value = CalneZa.StringModule.NUM_to_STRINGA_formato(CW.Custom_TEXTCONTROL_LimMinimum_ING_scaled, CW.CustomFormat)
@@ -666,7 +666,7 @@ Public Class FrmStripChartProp2
                 If wmin < wmax Then
                     If CW.Custom_TEXTCONTROL_LimMaximum_ING_scaled <> wmax Then
                         CW.Custom_TEXTCONTROL_LimMaximum_ING_scaled = wmax
-                        MelriZaCommonModule.ItemControllers(NumTask).SetTriggers(True)
+                        MelriZaCommonModule.ItemControllers(NumTask).Modified = True
                     End If
                 End If
                 gr.Cells("MaximumCS").Value = CalneZa.StringModule.NUM_to_STRINGA_formato(CW.Custom_TEXTCONTROL_LimMaximum_ING_scaled, CW.CustomFormat)
@@ -695,7 +695,7 @@ Public Class FrmStripChartProp2
             ' The hidden index column holds the 1-based Collegati position.
             Dim rw As Integer = CInt(EditorCell.GridRow.Cells("IndiceBase1ChartListCS").Value)
             Dim NumTask As Integer = CalibrationTools.GetActiveWindowIndex()
-            Dim kr As Integer = MelriZaCommonModule.ItemControllers(NumTask).ScreenHelper.Collegati(rw)
+            Dim kr As Integer = MelriZaCommonModule.ItemControllers(NumTask).ChartPane._channelIds(rw)
             Dim NotUsed As Boolean
             Dim CW As CtrlWinClass = CalibrationTools.FindControlById(NumTask, kr, NotUsed)
 

@@ -17,8 +17,8 @@ Namespace StripChartRefresh
                 If MelriZaCommonModule.FormStates(index).Loaded Then
                     If MelriZaCommonModule.FormStates(index).QuantitaOggettiFinestra > 0 Then
                         If MelriZaCommonModule.FormStates(index).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then
-                            MelriZaCommonModule.ItemControllers(index).ScreenHelper.ResetTimeAxis()
-                            MelriZaCommonModule.ItemControllers(index).ScreenHelper.UpdateTimeAxis(elapsedSeconds)
+                            MelriZaCommonModule.ItemControllers(index).ChartPane.ResetTimeWindow()
+                            MelriZaCommonModule.ItemControllers(index).ChartPane.UpdateTimeAxis(elapsedSeconds)
                         End If
                     End If
                 End If

@@ -466,5 +466,12 @@ Partial Friend Class DisplayController
         End If
     End Sub
 
+    ''' <summary>True while the page is a strip chart (the log takes such pages only in its fixed-area and snapshot modes).</summary>
+    Public ReadOnly Property DataRight_LogSignalStripChart As Boolean
+        Get
+            Return MelriZaCommonModule.FormStates(FormIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
+        End Get
+    End Property
+
 End Class
 End Namespace

@@ -1857,20 +1857,20 @@ Partial Module CalibrationTools
         ' setup, which also clears a flag set earlier by choosing a replacement device.
         If chartMode = 1 Then
 
-            MelriZaCommonModule.ItemControllers(winIndex).ScreenHelper.InitializeChart()
+            MelriZaCommonModule.ItemControllers(winIndex).ChartPane.CreateChart()
 
-            MelriZaCommonModule.FormStates(winIndex).Multiple_Track = (Not singleTrack) And MelriZaCommonModule.ItemControllers(winIndex).ScreenHelper.GetTrackCount() > 1
-            MelriZaCommonModule.ItemControllers(winIndex).ScreenHelper.ConfigureTracks(False, MelriZaCommonModule.FormStates(winIndex).Multiple_Track)
+            MelriZaCommonModule.FormStates(winIndex).Multiple_Track = (Not singleTrack) And MelriZaCommonModule.ItemControllers(winIndex).ChartPane.CountActiveChannels() > 1
+            MelriZaCommonModule.ItemControllers(winIndex).ChartPane.EnterDisplayMode(False, MelriZaCommonModule.FormStates(winIndex).Multiple_Track)
 
             MelriZaCommonModule.FormStates(winIndex).StatoDatiModificati = False
 
             ' A legend preference of 0 sets legend mode 0; other values leave the chart's own
             ' setting.
             If legendPreference = 0 Then
-                MelriZaCommonModule.ItemControllers(winIndex).ScreenHelper.SetLegendMode(0)
+                MelriZaCommonModule.ItemControllers(winIndex).ChartPane.SetLegendMode(0)
             End If
 
-            MelriZaCommonModule.ItemControllers(winIndex).ScreenHelper.RefreshChart()
+            MelriZaCommonModule.ItemControllers(winIndex).ChartPane.RefreshChannels()
 
         End If
 
