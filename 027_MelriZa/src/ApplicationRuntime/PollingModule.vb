@@ -1127,7 +1127,7 @@ Namespace ApplicationRuntime
                                                         End If
                                                     Case 104, 105
                                                         If MelriZaCommonModule.FormStates(windowIndex).ComunicazioneInFail Then
-                                                            MelriZaCommonModule.ItemControllers(windowIndex).CreateDeviceDriver(True, control, -1, False, True, True)
+                                                            MelriZaCommonModule.ItemControllers(windowIndex).LayoutDisplayControl(True, control, -1, False, True, True)
                                                         Else
                                                             If control.DaRefreshareInQuestoGiro Then
                                                                 Dim stabilityArray As MelriZa.Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(control.windowindex).GetCalibrationArray(control.MyKeyInCollection, stabilityArrayFound)

@@ -43,7 +43,7 @@ Partial Public Class frmProperties
                             ' Per-control rebuild runs only when the database switch succeeded and
                             ' more than one control is selected.
                             If MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).CountSelected() > 1 Then
-                                MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).CreateDeviceDriver(True, ctrlW, -1, False, True, True)
+                                MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).LayoutDisplayControl(True, ctrlW, -1, False, True, True)
                             End If
                         End If
 
@@ -54,7 +54,7 @@ Partial Public Class frmProperties
                         If MelriZaCommonModule.FormStates(ctrlW.windowindex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, ctrlW.DbMisCompleto_get, AppContext.AppContext.DeviceCatalog) Then
                             SuperDebugPrint(ctrlW.CorrectionTypeDaDDBReadOnly)
                             If MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).CountSelected() > 1 Then
-                                MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).CreateDeviceDriver(True, ctrlW, -1, False, True, True)
+                                MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).LayoutDisplayControl(True, ctrlW, -1, False, True, True)
                             End If
                         End If
 
@@ -144,7 +144,7 @@ Partial Public Class frmProperties
             If ctrlW.Selected Then
                 Select Case ctrlW.tipo
                     Case 6
-                        MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).CreateDeviceDriver(True, ctrlW, -1, False, True, True)
+                        MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).LayoutDisplayControl(True, ctrlW, -1, False, True, True)
                 End Select
             End If
         Next

@@ -180,7 +180,7 @@ Partial Public Class frmProperties
 
                     ' ApplyDeviceChanges runs before PushRedoState, so the redo state records the
                     ' element after its devices were updated.
-                    MelriZaCommonModule.ItemControllers(finestra).CreateDeviceDriver(True, MyCwc, -1, False, True, False)
+                    MelriZaCommonModule.ItemControllers(finestra).LayoutDisplayControl(True, MyCwc, -1, False, True, False)
                     MelriZaCommonModule.ItemControllers(finestra).PushRedoState(MyCwc)
                     MelriZaCommonModule.ItemControllers(finestra).Modified = True
 

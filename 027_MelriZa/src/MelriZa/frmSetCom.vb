@@ -255,7 +255,7 @@ Public Class frmSetCom
                 For Each ee5 As TalvaLor.CtrlWinClass In columns1.Values
                     If ee5.CtrlAggiornabile = True Then
                         If ee5.tipo = 6 Then
-                            MelriZaCommonModule.ItemControllers(ee5.windowindex).CreateDeviceDriver(True, ee5, -1, False, True, True)
+                            MelriZaCommonModule.ItemControllers(ee5.windowindex).LayoutDisplayControl(True, ee5, -1, False, True, True)
                         End If
                     End If
                 Next

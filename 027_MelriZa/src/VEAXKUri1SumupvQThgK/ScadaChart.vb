@@ -84,7 +84,7 @@ Partial Friend Class DisplayController
                     ' AddNewSlidingBar reports through CreatoDeviceDriver whether it already built
                     ' a driver. Only then is the second creation skipped.
                     If Not CreatoDeviceDriver Then
-                        CreateDeviceDriver(False, ctrlincollato, -1, False, True, True)
+                        LayoutDisplayControl(False, ctrlincollato, -1, False, True, True)
                     End If
                     PushRedoState(ctrlincollato)
                     PasteSelectedControls = True
@@ -193,7 +193,7 @@ Partial Friend Class DisplayController
                     Me.TryGetControl(CtrlCopiato.MyKeyInCollection, visibile, SwcCopy)
                     If visibile Then
                         SwcCopy.Visible = True
-                        CreateDeviceDriver(False, CtrlCopiato, -1, False, True, True)
+                        LayoutDisplayControl(False, CtrlCopiato, -1, False, True, True)
                         PushRedoState(CtrlCopiato)
                     End If
                 End If
@@ -228,7 +228,7 @@ Partial Friend Class DisplayController
                     Me.TryGetControl(CtrlCopiato.MyKeyInCollection, visibile, SwcCopy)
                     If visibile Then
                         SwcCopy.Visible = True
-                        CreateDeviceDriver(False, CtrlCopiato, -1, False, True, True)
+                        LayoutDisplayControl(False, CtrlCopiato, -1, False, True, True)
                         PushRedoState(CtrlCopiato)
                     End If
                 End If
@@ -284,7 +284,7 @@ Partial Friend Class DisplayController
                                     If visibile Then
                                         SwcCopyOrLabelCopy.Visible = True
                                         CreatoDeviceDriver = False
-                                        CreateDeviceDriver(False, CtrlCopiato, -1, CreatoDeviceDriver, True, True)
+                                        LayoutDisplayControl(False, CtrlCopiato, -1, CreatoDeviceDriver, True, True)
                                         PushRedoState(CtrlCopiato)
                                     End If
                             End Select
@@ -305,7 +305,7 @@ Partial Friend Class DisplayController
                                     If visibile Then
                                         SwcCopyOrLabelCopy.Visible = True
                                         CreatoDeviceDriver = False
-                                        CreateDeviceDriver(False, CtrlCopiato, -1, CreatoDeviceDriver, True, True)
+                                        LayoutDisplayControl(False, CtrlCopiato, -1, CreatoDeviceDriver, True, True)
                                         PushRedoState(CtrlCopiato)
                                     End If
                             End Select
@@ -357,7 +357,7 @@ Partial Friend Class DisplayController
                                     If visibile Then
                                         SwcCopyOrLabelCopy.Visible = True
                                         CreatoDeviceDriver = False
-                                        CreateDeviceDriver(False, CtrlCopiato, -1, CreatoDeviceDriver, True, True)
+                                        LayoutDisplayControl(False, CtrlCopiato, -1, CreatoDeviceDriver, True, True)
                                         PushRedoState(CtrlCopiato)
                                     End If
                             End Select

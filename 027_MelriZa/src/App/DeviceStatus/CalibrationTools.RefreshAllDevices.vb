@@ -182,7 +182,7 @@ Partial Module CalibrationTools
                                                 Case 104, 105
                                                     ' Both calibration cases bind through the control's
                                                     ' own windowindex, not through j.
-                                                    MelriZaCommonModule.ItemControllers(ctr1.windowindex).CreateDeviceDriver(True, ctr1, -1, False, True, True)
+                                                    MelriZaCommonModule.ItemControllers(ctr1.windowindex).LayoutDisplayControl(True, ctr1, -1, False, True, True)
                                                     Dim stabilita As Boolean
                                                     Dim collezioneDati As Controllo_tipo_CalibrationArray
                                                     collezioneDati = MelriZaCommonModule.ItemControllers(ctr1.windowindex).GetCalibrationArray(ctr1.MyKeyInCollection, calibrationArrayFound)
@@ -219,7 +219,7 @@ Partial Module CalibrationTools
                                                     ctr1.LarghezzaTesto2 = 0
                                                     ctr1.LarghezzaTestoV = 0
 
-                                                    MelriZaCommonModule.ItemControllers(ctr1.windowindex).CreateDeviceDriver(True, ctr1, -1, False, True, True)
+                                                    MelriZaCommonModule.ItemControllers(ctr1.windowindex).LayoutDisplayControl(True, ctr1, -1, False, True, True)
 
                                                     ctr1.SettaLetturaContinua()
                                                     ctr1.RisultatoUltimaLettura = False
@@ -645,7 +645,7 @@ Partial Module CalibrationTools
                                                         ' always before the control is bound.
                                                         ctr.VarAddressAndSize.RicalcolaIndirizzoASize(AppContext.AppContext.Devices(0).ECTCommObj, ctr.DbMisBasePuro_get, MelriZaCommonModule.IsGridVisible)
 
-                                                        MelriZaCommonModule.ItemControllers(ctr.windowindex).CreateDeviceDriver(True, ctr, -1, False, False, True)
+                                                        MelriZaCommonModule.ItemControllers(ctr.windowindex).LayoutDisplayControl(True, ctr, -1, False, False, True)
                                                     End If
 
                                             End Select

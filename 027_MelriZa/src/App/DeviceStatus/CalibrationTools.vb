@@ -1043,7 +1043,7 @@ Partial Module CalibrationTools
         If ControlCache.ContainsKey(newFormIndex) Then
             For Each loadedCtrl In ControlCache(newFormIndex).Values
                 Dim addFailed As Boolean = False
-                ItemControllers(newFormIndex).CreateDeviceDriver(True, loadedCtrl, -1, addFailed, True, True)
+                ItemControllers(newFormIndex).LayoutDisplayControl(True, loadedCtrl, -1, addFailed, True, True)
                 Dim nowTick As Long
                 ' A failed add aborts the open the same way as a failed duplicate check: all items
                 ' are deleted and the window closed.
