@@ -16,7 +16,6 @@ Partial Public Class Controllo_tipo_CalibrationArray
     Inherits UserControl
 #Region " Declarations "
 
-    Private elemento_array As ContenutoArray
 #End Region
 #Region " Aggiorna evidenziazione break point attivo "
     Public Sub Aggiorna_breakpoint_attivo_in_Grid(ByVal dato1 As Double, ByVal dato2 As Double)
@@ -80,7 +79,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             Else
                 ' Indices are 1-based and must lie inside both the colour vectors and the grid.
                 ' Otherwise the previous breakpoint is kept.
-                If row_min_trovata > 0 And col_min_trovata > 0 And elemento_array.UBound_vettore_colori(2) >= row_min_trovata And elemento_array.UBound_vettore_colori(3) >= col_min_trovata And row_min_trovata <= GetRowCount() And col_min_trovata <= GetColumnCount() Then
+                If row_min_trovata > 0 And col_min_trovata > 0 And VETTORE_VISUALIZZATO.UBound_vettore_colori(2) >= row_min_trovata And VETTORE_VISUALIZZATO.UBound_vettore_colori(3) >= col_min_trovata And row_min_trovata <= GetRowCount() And col_min_trovata <= GetColumnCount() Then
                     ' Colouring and scrolling happen only with the grid shown, but the found
                     ' breakpoint is stored either way.
                     If SetBpAnimation Then
@@ -230,7 +229,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             Else
                 ' The top interval index is one past the grid, so it fails this test and falls to
                 ' the branch below.
-                If row_min_trovata > 0 And col_min_trovata > 0 And elemento_array.UBound_vettore_colori(2) >= row_min_trovata And elemento_array.UBound_vettore_colori(3) >= col_min_trovata And row_min_trovata <= GetRowCount() And col_min_trovata <= GetColumnCount() Then
+                If row_min_trovata > 0 And col_min_trovata > 0 And VETTORE_VISUALIZZATO.UBound_vettore_colori(2) >= row_min_trovata And VETTORE_VISUALIZZATO.UBound_vettore_colori(3) >= col_min_trovata And row_min_trovata <= GetRowCount() And col_min_trovata <= GetColumnCount() Then
                     If SetBpAnimation Then
                         ripristina_colore_ex_breakpoint_attivo_in_Grid()
                         SetHeaderColors(Grid_New, row_min_trovata, col_min_trovata)

@@ -9,7 +9,6 @@ Partial Public Class Controllo_tipo_CalibrationArray
     Inherits System.Windows.Forms.UserControl
 
     Private oggettoInModifica As OggettoDescrittoreClass
-    Private vettore_convertito_Vis As ContenutoArray
 
 
     ''' <summary>
@@ -254,16 +253,16 @@ Partial Public Class Controllo_tipo_CalibrationArray
         ' A 1-byte value is read through a Byte variable and wider values through UInt64. NByte is
         ' also passed to Bintoing_X, which converts the raw value.
         If NByte = 1 Then
-            value_Vis = vettore_convertito_Vis.Vettore_visualizzato(0, c1, c2)
+            value_Vis = VETTORE_VISUALIZZATO.Vettore_visualizzato(0, c1, c2)
             valore_attuale = convertitore.Bintoing_X(value_Vis, NByte, Signed)
 
-            value_def = vettore_convertito_Vis.Vettore_default(0, c1, c2)
+            value_def = VETTORE_VISUALIZZATO.Vettore_default(0, c1, c2)
             valore_default = convertitore.Bintoing_X(value_def, NByte, Signed)
         Else
-            value_Vis_2 = vettore_convertito_Vis.Vettore_visualizzato(0, c1, c2)
+            value_Vis_2 = VETTORE_VISUALIZZATO.Vettore_visualizzato(0, c1, c2)
             valore_attuale = convertitore.Bintoing_X(value_Vis_2, NByte, Signed)
 
-            value_def_2 = vettore_convertito_Vis.Vettore_default(0, c1, c2)
+            value_def_2 = VETTORE_VISUALIZZATO.Vettore_default(0, c1, c2)
 
             valore_default = convertitore.Bintoing_X(value_def_2, NByte, Signed)
         End If
@@ -321,10 +320,10 @@ Partial Public Class Controllo_tipo_CalibrationArray
         Dim colonne_max As Integer
         ' The loop bounds come from the default array, so the displayed array has to be at least
         ' as large on dimensions 2 and 3.
-        righe_max = vettore_convertito_Vis.UBound_vettore_default(2)
+        righe_max = VETTORE_VISUALIZZATO.UBound_vettore_default(2)
         For jj = 0 To righe_max
 
-            colonne_max = vettore_convertito_Vis.UBound_vettore_default(3)
+            colonne_max = VETTORE_VISUALIZZATO.UBound_vettore_default(3)
 
 
             For kk = 0 To colonne_max
@@ -332,7 +331,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 ' Only the cell where both indices are zero is left out of the comparison. Every
                 ' other cell along row 0 and column 0 is still checked.
                 If jj > 0 Or kk > 0 Then
-                    If vettore_convertito_Vis.Vettore_default(0, jj, kk) <> vettore_convertito_Vis.Vettore_visualizzato(0, jj, kk) Then
+                    If VETTORE_VISUALIZZATO.Vettore_default(0, jj, kk) <> VETTORE_VISUALIZZATO.Vettore_visualizzato(0, jj, kk) Then
                         immutato = False
                         Exit For
                     End If
@@ -395,13 +394,13 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
             AppContext.AppContext.GridFilterService.InizializzaDati(0, FormStates(_currentIndex).Base, _
                                                                       ArrayOfModifiedBytes, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, oggettoInModifica, AppContext.AppContext.LanguageData, _
-                                                                      AppContext.AppContext.LanguageData, OperatorName, CInt(ThresholdLevel), vettore_convertito_Vis, vettore_taratura_convertito, _
+                                                                      AppContext.AppContext.LanguageData, OperatorName, CInt(ThresholdLevel), VETTORE_VISUALIZZATO, vettore_taratura_convertito, _
                                                                       changed_array, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, _
                                                                       HeaderHeight, GetRowCount2(), GetColumnCount2(), oggettoInModifica.Bp2Count, oggettoInModifica.Bp1Count, IsRefreshing, NextIndex, FormStates(_currentIndex).CalibrazionePassaggio)
 
             AppContext.AppContext.GridFilterService.Annulla_modifiche_ARRAY()
 
-            AppContext.AppContext.GridFilterService.RecuperaDatiModificati(vettore_convertito_Vis, vettore_taratura_convertito, changed_array, ArrayOfModifiedBytes)
+            AppContext.AppContext.GridFilterService.RecuperaDatiModificati(VETTORE_VISUALIZZATO, vettore_taratura_convertito, changed_array, ArrayOfModifiedBytes)
 
             RiCreaTabellaValori(vettore_taratura_convertito)
             _dataModified = changed_array
@@ -487,12 +486,12 @@ Partial Public Class Controllo_tipo_CalibrationArray
     ''' </summary>
     Public Sub MemorizzoSituazionePrimaDellaConferma()
 
-        ReDim CellIndexGrid(vettore_convertito_Vis.UBound_vettore_default(2), vettore_convertito_Vis.UBound_vettore_default(3))
-        For ii As Integer = 0 To vettore_convertito_Vis.UBound_vettore_default(2)
+        ReDim CellIndexGrid(VETTORE_VISUALIZZATO.UBound_vettore_default(2), VETTORE_VISUALIZZATO.UBound_vettore_default(3))
+        For ii As Integer = 0 To VETTORE_VISUALIZZATO.UBound_vettore_default(2)
 
-            For jj As Integer = 0 To vettore_convertito_Vis.UBound_vettore_default(3)
+            For jj As Integer = 0 To VETTORE_VISUALIZZATO.UBound_vettore_default(3)
                 If ii > 0 Or jj > 0 Then
-                    CellIndexGrid(ii, jj) = vettore_convertito_Vis.Vettore_default(0, ii, jj)
+                    CellIndexGrid(ii, jj) = VETTORE_VISUALIZZATO.Vettore_default(0, ii, jj)
                 End If
             Next jj
 
@@ -510,7 +509,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             For ii As Integer = 0 To Grid_New.RowCount
                 For jj As Integer = 0 To Grid_New.ColumnCount
                     If ii > 0 Or jj > 0 Then
-                        vettore_convertito_Vis.Vettore_visualizzato(0, ii, jj) = CellIndexGrid(ii, jj)
+                        VETTORE_VISUALIZZATO.Vettore_visualizzato(0, ii, jj) = CellIndexGrid(ii, jj)
                     End If
 
                 Next jj

@@ -26,7 +26,6 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
 #Region "Dichiarazione Variabili"
 
-    Private mMyBP As ContenutoArray
 
 #End Region
 
@@ -359,11 +358,11 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 If iR = 0 And iC = 0 Then
                 Else
                     If iR = 0 Or iC = 0 Then
-                        mMyBP.Vettore_colori(0, iR, iC) = COLORE_INTESTAZIONI
+                        VETTORE_VISUALIZZATO.Vettore_colori(0, iR, iC) = COLORE_INTESTAZIONI
                         SetHeaderForeColor(Grid_New, iR, iC, Color.Black)
                         SetHeaderBackColor(Grid_New, iR, iC, COLORE_INTESTAZIONI)
                     Else
-                        mMyBP.Vettore_colori(0, iR, iC) = COLORE_VALORI
+                        VETTORE_VISUALIZZATO.Vettore_colori(0, iR, iC) = COLORE_VALORI
                     End If
                 End If
             Next iC
@@ -378,11 +377,11 @@ Partial Public Class Controllo_tipo_CalibrationArray
         Dim iR As Integer
         ' Both arrays are cleared with the bounds of Vettore_default, so Vettore_visualizzato must
         ' be at least that large.
-        For iR = 0 To mMyBP.UBound_vettore_default(2)
-            For iC = 0 To mMyBP.UBound_vettore_default(3)
+        For iR = 0 To VETTORE_VISUALIZZATO.UBound_vettore_default(2)
+            For iC = 0 To VETTORE_VISUALIZZATO.UBound_vettore_default(3)
 
-                mMyBP.Vettore_default(0, iR, iC) = 0
-                mMyBP.Vettore_visualizzato(0, iR, iC) = 0
+                VETTORE_VISUALIZZATO.Vettore_default(0, iR, iC) = 0
+                VETTORE_VISUALIZZATO.Vettore_visualizzato(0, iR, iC) = 0
 
             Next iC
         Next iR
@@ -546,7 +545,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
         ' Each row's breakpoint is compared with the first row's breakpoint, not with the row just
         ' above it.
-        tmpCriterio = mMyBP.Vettore_visualizzato(0, 1, 0) 'Prendo il valore della cella valori.
+        tmpCriterio = VETTORE_VISUALIZZATO.Vettore_visualizzato(0, 1, 0) 'Prendo il valore della cella valori.
 
         SetRowVisible(1, True)
 
@@ -568,7 +567,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 ' On a match the previous row is hidden, or greyed when NextIndex is not 0, and
                 ' this row is shown. Across a run of repeats only the last row stays visible or
                 ' black, and ActiveRowIndex ends on it.
-                If mMyBP.Vettore_visualizzato(0, iR, 0) = tmpCriterio Then ' Controllo le cose visualizzate.
+                If VETTORE_VISUALIZZATO.Vettore_visualizzato(0, iR, 0) = tmpCriterio Then ' Controllo le cose visualizzate.
 
                     If MelriZaCommonModule.NextIndex = 0 Then
                         SetRowVisible(iR - 1, False)
@@ -587,9 +586,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
                         'Qua controllo le varie colonne.
                         'Se trovo che sono la stessa metto a new i due valori delle bp.
                         For iCb = 1 To GetColumnCount()
-                            If mMyBP.Vettore_visualizzato(0, iRb, iCb) = mMyBP.Vettore_visualizzato(0, iR, iCb) Then
+                            If VETTORE_VISUALIZZATO.Vettore_visualizzato(0, iRb, iCb) = VETTORE_VISUALIZZATO.Vettore_visualizzato(0, iR, iCb) Then
                             Else
-                                mMyBP.Vettore_visualizzato(0, iRb, iCb) = mMyBP.Vettore_visualizzato(0, iR, iCb)
+                                VETTORE_VISUALIZZATO.Vettore_visualizzato(0, iRb, iCb) = VETTORE_VISUALIZZATO.Vettore_visualizzato(0, iR, iCb)
                                 UpdateCellDisplay(iRb, iCb, False)
 
                             End If
@@ -627,7 +626,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         'il masssimo e metterla visibile).
         '
 
-        tmpCriterio = mMyBP.Vettore_visualizzato(0, 0, 1)
+        tmpCriterio = VETTORE_VISUALIZZATO.Vettore_visualizzato(0, 0, 1)
 
         If MelriZaCommonModule.NextIndex = 0 Then
             SetColumnVisible(1, True)
@@ -644,7 +643,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             ' hidden or greyed and merged the same way as rows.
             For iC = 2 To tmp
                 'per trovare le colonne uguali le devo confrontare con la 1 riga.
-                If mMyBP.Vettore_visualizzato(0, 0, iC) = tmpCriterio Then
+                If VETTORE_VISUALIZZATO.Vettore_visualizzato(0, 0, iC) = tmpCriterio Then
                     'sono uguali
 
                     If MelriZaCommonModule.NextIndex = 0 Then
@@ -665,9 +664,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
                         'Qua controllo le varie righe.
                         'Se trovo che sono la stessa metto a new i due valori delle bp.
                         For iRb = 1 To GetRowCount()
-                            If mMyBP.Vettore_visualizzato(0, iRb, iCb) = mMyBP.Vettore_visualizzato(0, iRb, iC) Then
+                            If VETTORE_VISUALIZZATO.Vettore_visualizzato(0, iRb, iCb) = VETTORE_VISUALIZZATO.Vettore_visualizzato(0, iRb, iC) Then
                             Else
-                                mMyBP.Vettore_visualizzato(0, iRb, iCb) = mMyBP.Vettore_visualizzato(0, iRb, iC)
+                                VETTORE_VISUALIZZATO.Vettore_visualizzato(0, iRb, iCb) = VETTORE_VISUALIZZATO.Vettore_visualizzato(0, iRb, iC)
                                 UpdateCellDisplay(iRb, iCb, False)
                             End If
                         Next iRb

@@ -26,7 +26,6 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
 #Region " ATTRIBUTI PRIVATI "
 
-    Private ContArray As ContenutoArray
 
 #End Region
 
@@ -87,7 +86,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             ' With a single row, header cell (1, 0) is always given the header colour and is
             ' always repainted, whether or not SetCellColor changed it.
             If NRighe = 1 Then
-                ContArray.Vettore_colori(0, 1, 0) = CalneZa.ECTConst.COLORE_INTESTAZIONI
+                VETTORE_VISUALIZZATO.Vettore_colori(0, 1, 0) = CalneZa.ECTConst.COLORE_INTESTAZIONI
                 Indice(1, 0) = True
             End If
 
@@ -95,7 +94,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 For j = 0 To NColonne
                     If (j > 0) Or (i > 0) Then
                         ' Only cells whose colour changed in this pass are repainted.
-                        If Indice(i, j) Then SetHeaderBackColor(Grid_New, i, j, ContArray.Vettore_colori(0, i, j))
+                        If Indice(i, j) Then SetHeaderBackColor(Grid_New, i, j, VETTORE_VISUALIZZATO.Vettore_colori(0, i, j))
                     End If
                 Next
             Next
@@ -156,10 +155,10 @@ Partial Public Class Controllo_tipo_CalibrationArray
         End If
 
 
-        VettoreBin = CType(ContArray.Vettore_visualizzato(0, Riga, Colonna), ULong)
+        VettoreBin = CType(VETTORE_VISUALIZZATO.Vettore_visualizzato(0, Riga, Colonna), ULong)
         Value = ElementScalingObject.Bintoing_X(VettoreBin, DBTable_Colonna_Tipo(ElementDataRow), CBool(ElementDataRow("Signed")))
 
-        qwe = CType(ContArray.Vettore_default(0, Riga, Colonna), ULong)
+        qwe = CType(VETTORE_VISUALIZZATO.Vettore_default(0, Riga, Colonna), ULong)
         [Default] = ElementScalingObject.Bintoing_X(qwe, DBTable_Colonna_Tipo(ElementDataRow), CBool(ElementDataRow("Signed")))
 
         ValueBin = VettoreBin
@@ -187,7 +186,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
         If conv Is Nothing Then Exit Sub
 
-        VettoreBinario = CType(ContArray.Vettore_visualizzato(0, Riga, Colonna), ULong)
+        VettoreBinario = CType(VETTORE_VISUALIZZATO.Vettore_visualizzato(0, Riga, Colonna), ULong)
         OutputWord = conv.Bintoing_X(VettoreBinario, DBTable_Colonna_Tipo(ElementDataRow), CBool(ElementDataRow("Signed")))
 
         ' The converted value is written only while the grid is visible, unless force is set.
@@ -247,23 +246,23 @@ Partial Public Class Controllo_tipo_CalibrationArray
         'il plus o minus va sempre scritto
 
 
-        If ContArray.Vettore_default(0, r, c) = ContArray.Vettore_visualizzato(0, r, c) Then
+        If VETTORE_VISUALIZZATO.Vettore_default(0, r, c) = VETTORE_VISUALIZZATO.Vettore_visualizzato(0, r, c) Then
             'se default uguale a attuale controllo se il colore è quello da impostare
-            If ContArray.Vettore_colori(0, r, c) <> Colore Then
-                ContArray.Vettore_colori(0, r, c) = Colore
+            If VETTORE_VISUALIZZATO.Vettore_colori(0, r, c) <> Colore Then
+                VETTORE_VISUALIZZATO.Vettore_colori(0, r, c) = Colore
                 Modificato = True
             End If
         Else
 
             Dim ColoreModif As Color
-            If ContArray.Vettore_default(0, r, c) < ContArray.Vettore_visualizzato(0, r, c) Then
+            If VETTORE_VISUALIZZATO.Vettore_default(0, r, c) < VETTORE_VISUALIZZATO.Vettore_visualizzato(0, r, c) Then
                 ColoreModif = CalneZa.ECTConst.COLORE_MODIFICHE_PLUS
             Else
                 ColoreModif = CalneZa.ECTConst.COLORE_MODIFICHE_MINUS
             End If
 
-            If ContArray.Vettore_colori(0, r, c) <> ColoreModif Then
-                ContArray.Vettore_colori(0, r, c) = ColoreModif
+            If VETTORE_VISUALIZZATO.Vettore_colori(0, r, c) <> ColoreModif Then
+                VETTORE_VISUALIZZATO.Vettore_colori(0, r, c) = ColoreModif
                 Modificato = True
                 ' bErrore is raised only when a plus or minus colour is newly applied. A cell that
                 ' already shows that colour does not raise it again.

@@ -18,7 +18,6 @@ Partial Public Class Controllo_tipo_CalibrationArray
     ''' </summary>
     Private myOwnDeviceDescriptor As CalneZa.OggettoDescrittoreClass
 
-    Private MyContentClass As ContenutoArray
 
 
     Private Sub HandleToolbarButton(ByVal NomeTag As String)
@@ -106,7 +105,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                     ' _dataModified. It is written back only after an accepted edit.
                     local_data_modified = _dataModified
 
-                    AppContext.AppContext.GridFilterService.InizializzaDati(0, MelriZaCommonModule.FormStates(_currentIndex).Base, modified_byte_list_array, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, myOwnDeviceDescriptor, AppContext.AppContext.DatiDaConfCSV, AppContext.AppContext.LoadedCsv, MelriZaCommonModule.OperatorName, CInt(MelriZaCommonModule.ThresholdLevel), MyContentClass, starting_array_0based, local_data_modified, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, GetRowCount2(), GetColumnCount2(), myOwnDeviceDescriptor.Bp2Count, myOwnDeviceDescriptor.Bp1Count, IsRefreshing, MelriZaCommonModule.NextIndex, MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio)
+                    AppContext.AppContext.GridFilterService.InizializzaDati(0, MelriZaCommonModule.FormStates(_currentIndex).Base, modified_byte_list_array, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, myOwnDeviceDescriptor, AppContext.AppContext.DatiDaConfCSV, AppContext.AppContext.LoadedCsv, MelriZaCommonModule.OperatorName, CInt(MelriZaCommonModule.ThresholdLevel), VETTORE_VISUALIZZATO, starting_array_0based, local_data_modified, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, GetRowCount2(), GetColumnCount2(), myOwnDeviceDescriptor.Bp2Count, myOwnDeviceDescriptor.Bp1Count, IsRefreshing, MelriZaCommonModule.NextIndex, MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio)
 
                     ' The edit only counts when the filter returns True. Otherwise
                     ' local_data_modified is dropped, so _dataModified and the table stay as they
@@ -116,7 +115,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                         ' Collect the changed bytes before rebuilding the table.
                         ' RiCreaTabellaValori reads starting_array_0based, which must already hold
                         ' the edited values.
-                        AppContext.AppContext.GridFilterService.RecuperaDatiModificati(MyContentClass, starting_array_0based, local_data_modified, modified_byte_list_array)
+                        AppContext.AppContext.GridFilterService.RecuperaDatiModificati(VETTORE_VISUALIZZATO, starting_array_0based, local_data_modified, modified_byte_list_array)
 
                         RiCreaTabellaValori(starting_array_0based)
                         _dataModified = local_data_modified
@@ -174,11 +173,11 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                     local_data_modified = _dataModified
 
-                    AppContext.AppContext.GridFilterService.InizializzaDati(0, MelriZaCommonModule.FormStates(_currentIndex).Base, modified_byte_list_array, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, myOwnDeviceDescriptor, AppContext.AppContext.DatiDaConfCSV, AppContext.AppContext.LoadedCsv, MelriZaCommonModule.OperatorName, CInt(MelriZaCommonModule.ThresholdLevel), MyContentClass, starting_array_0based, local_data_modified, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, GetRowCount2(), GetColumnCount2(), myOwnDeviceDescriptor.Bp2Count, myOwnDeviceDescriptor.Bp1Count, IsRefreshing, MelriZaCommonModule.NextIndex, MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio)
+                    AppContext.AppContext.GridFilterService.InizializzaDati(0, MelriZaCommonModule.FormStates(_currentIndex).Base, modified_byte_list_array, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, myOwnDeviceDescriptor, AppContext.AppContext.DatiDaConfCSV, AppContext.AppContext.LoadedCsv, MelriZaCommonModule.OperatorName, CInt(MelriZaCommonModule.ThresholdLevel), VETTORE_VISUALIZZATO, starting_array_0based, local_data_modified, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, GetRowCount2(), GetColumnCount2(), myOwnDeviceDescriptor.Bp2Count, myOwnDeviceDescriptor.Bp1Count, IsRefreshing, MelriZaCommonModule.NextIndex, MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio)
 
                     If AppContext.AppContext.GridFilterService.Grid_key_filter(AppContext.AppContext.LastKey, IsDirty, 6, y, z, s__taccia_1, val_BP01_1, val_BP01_2, s_BP01_taccia_1, s_BP01_taccia_2, s_BP01_taccia_3, ind_BP01_taccia, val_BP02_1, val_BP02_2, s__taccia_BP02_1, s__taccia_BP02_2, s__taccia_BP02_3, eur_unit_per_msvv_BP02_array, s__taccia_BP03_1, s__taccia_BP03_2, s__taccia_BP03_3, dblVal_BP03_array, correzione_assoluta_valore, correzione_percentuale_valore, Valore_input_diretto) Then
 
-                        AppContext.AppContext.GridFilterService.RecuperaDatiModificati(MyContentClass, starting_array_0based, local_data_modified, modified_byte_list_array)
+                        AppContext.AppContext.GridFilterService.RecuperaDatiModificati(VETTORE_VISUALIZZATO, starting_array_0based, local_data_modified, modified_byte_list_array)
 
                         RiCreaTabellaValori(starting_array_0based)
                         _dataModified = local_data_modified
@@ -236,7 +235,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                     local_data_modified = _dataModified
 
-                    AppContext.AppContext.GridFilterService.InizializzaDati(0, MelriZaCommonModule.FormStates(_currentIndex).Base, modified_byte_list_array, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, myOwnDeviceDescriptor, AppContext.AppContext.DatiDaConfCSV, AppContext.AppContext.LoadedCsv, MelriZaCommonModule.OperatorName, CInt(MelriZaCommonModule.ThresholdLevel), MyContentClass, starting_array_0based, local_data_modified, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, GetRowCount2(), GetColumnCount2(), myOwnDeviceDescriptor.Bp2Count, myOwnDeviceDescriptor.Bp1Count, IsRefreshing, MelriZaCommonModule.NextIndex, MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio)
+                    AppContext.AppContext.GridFilterService.InizializzaDati(0, MelriZaCommonModule.FormStates(_currentIndex).Base, modified_byte_list_array, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, myOwnDeviceDescriptor, AppContext.AppContext.DatiDaConfCSV, AppContext.AppContext.LoadedCsv, MelriZaCommonModule.OperatorName, CInt(MelriZaCommonModule.ThresholdLevel), VETTORE_VISUALIZZATO, starting_array_0based, local_data_modified, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, GetRowCount2(), GetColumnCount2(), myOwnDeviceDescriptor.Bp2Count, myOwnDeviceDescriptor.Bp1Count, IsRefreshing, MelriZaCommonModule.NextIndex, MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio)
 
                     ' BUTTON03 and BUTTON303 follow the same edit path. They differ only in the
                     ' code passed to Grid_key_filter: 8 for BUTTON303, 1 otherwise.
@@ -248,7 +247,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                     If AppContext.AppContext.GridFilterService.Grid_key_filter(AppContext.AppContext.LastKey, IsDirty, key_manip, y, z, s__taccia_1, val_BP01_1, val_BP01_2, s_BP01_taccia_1, s_BP01_taccia_2, s_BP01_taccia_3, ind_BP01_taccia, val_BP02_1, val_BP02_2, s__taccia_BP02_1, s__taccia_BP02_2, s__taccia_BP02_3, eur_unit_per_msvv_BP02_array, s__taccia_BP03_1, s__taccia_BP03_2, s__taccia_BP03_3, dblVal_BP03_array, correzione_assoluta_valore, correzione_percentuale_valore, Valore_input_diretto) Then
 
-                        AppContext.AppContext.GridFilterService.RecuperaDatiModificati(MyContentClass, starting_array_0based, local_data_modified, modified_byte_list_array)
+                        AppContext.AppContext.GridFilterService.RecuperaDatiModificati(VETTORE_VISUALIZZATO, starting_array_0based, local_data_modified, modified_byte_list_array)
 
                         RiCreaTabellaValori(starting_array_0based)
                         _dataModified = local_data_modified

@@ -359,10 +359,10 @@ Partial Public Class Controllo_tipo_CalibrationArray
                             ' wider ones through ULong. Bintoing_X converts them with the same
                             ' scaling as the table, so both lines share the Y axis.
                             If DialogService.MessageBoxHelper.GetDataSize(dataFieldRow) = 1 Then
-                                intval = CByte(_calibrationData.Vettore_default(0, 1, j))
+                                intval = CByte(VETTORE_VISUALIZZATO.Vettore_default(0, 1, j))
                                 z = myLinearScale.Bintoing_X(intval, DialogService.MessageBoxHelper.GetDataSize(dataFieldRow), CBool(dataFieldRow("Signed")))
                             Else
-                                longval = CULng(_calibrationData.Vettore_default(0, 1, j))
+                                longval = CULng(VETTORE_VISUALIZZATO.Vettore_default(0, 1, j))
                                 z = myLinearScale.Bintoing_X(longval, DialogService.MessageBoxHelper.GetDataSize(dataFieldRow), CBool(dataFieldRow("Signed")))
                             End If
                             Dim point As New NDataPoint(y, z)
@@ -375,10 +375,10 @@ Partial Public Class Controllo_tipo_CalibrationArray
                             y = ParseCellValue(GetHeaderText(0, j))
 
                             If DialogService.MessageBoxHelper.GetDataSize(dataFieldRow) = 1 Then
-                                intval = CByte(_calibrationData.Vettore_default(0, 1, j))
+                                intval = CByte(VETTORE_VISUALIZZATO.Vettore_default(0, 1, j))
                                 z = myLinearScale.Bintoing_X(intval, DialogService.MessageBoxHelper.GetDataSize(dataFieldRow), CBool(dataFieldRow("Signed")))
                             Else
-                                longval = CULng(_calibrationData.Vettore_default(0, 1, j))
+                                longval = CULng(VETTORE_VISUALIZZATO.Vettore_default(0, 1, j))
                                 z = myLinearScale.Bintoing_X(longval, DialogService.MessageBoxHelper.GetDataSize(dataFieldRow), CBool(dataFieldRow("Signed")))
                             End If
                             Dim point As New NDataPoint(y, z)
@@ -487,10 +487,10 @@ Partial Public Class Controllo_tipo_CalibrationArray
                                 y = ParseCellValue(GetHeaderText(0, j))
 
                                 If DialogService.MessageBoxHelper.GetDataSize(dataFieldRow) = 1 Then
-                                    intval = CByte(_calibrationData.Vettore_default(0, t1, j))
+                                    intval = CByte(VETTORE_VISUALIZZATO.Vettore_default(0, t1, j))
                                     z = myLinearScale.Bintoing_X(intval, DialogService.MessageBoxHelper.GetDataSize(dataFieldRow), CBool(dataFieldRow("Signed")))
                                 Else
-                                    longval = CULng(_calibrationData.Vettore_default(0, t1, j))
+                                    longval = CULng(VETTORE_VISUALIZZATO.Vettore_default(0, t1, j))
                                     z = myLinearScale.Bintoing_X(longval, DialogService.MessageBoxHelper.GetDataSize(dataFieldRow), CBool(dataFieldRow("Signed")))
                                 End If
                                 Dim point As New NDataPoint(y, z)
@@ -502,10 +502,10 @@ Partial Public Class Controllo_tipo_CalibrationArray
                                 y = ParseCellValue(GetHeaderText(0, j))
 
                                 If DialogService.MessageBoxHelper.GetDataSize(dataFieldRow) = 1 Then
-                                    intval = CByte(_calibrationData.Vettore_default(0, t1, j))
+                                    intval = CByte(VETTORE_VISUALIZZATO.Vettore_default(0, t1, j))
                                     z = myLinearScale.Bintoing_X(intval, DialogService.MessageBoxHelper.GetDataSize(dataFieldRow), CBool(dataFieldRow("Signed")))
                                 Else
-                                    longval = CULng(_calibrationData.Vettore_default(0, t1, j))
+                                    longval = CULng(VETTORE_VISUALIZZATO.Vettore_default(0, t1, j))
                                     z = myLinearScale.Bintoing_X(longval, DialogService.MessageBoxHelper.GetDataSize(dataFieldRow), CBool(dataFieldRow("Signed")))
                                 End If
                                 Dim point As New NDataPoint(y, z)
@@ -640,10 +640,10 @@ Partial Public Class Controllo_tipo_CalibrationArray
                                 y = ParseCellValue(GetHeaderText(j, 0))
 
                                 If DialogService.MessageBoxHelper.GetDataSize(dataFieldRow) = 1 Then
-                                    intval = CByte(_calibrationData.Vettore_default(0, j, t1))
+                                    intval = CByte(VETTORE_VISUALIZZATO.Vettore_default(0, j, t1))
                                     z = myLinearScale.Bintoing_X(intval, DialogService.MessageBoxHelper.GetDataSize(dataFieldRow), CBool(dataFieldRow("Signed")))
                                 Else
-                                    longval = CULng(_calibrationData.Vettore_default(0, j, t1))
+                                    longval = CULng(VETTORE_VISUALIZZATO.Vettore_default(0, j, t1))
                                     z = myLinearScale.Bintoing_X(longval, DialogService.MessageBoxHelper.GetDataSize(dataFieldRow), CBool(dataFieldRow("Signed")))
                                 End If
                                 Dim point As New NDataPoint(y, z)
@@ -656,10 +656,10 @@ Partial Public Class Controllo_tipo_CalibrationArray
                                 y = ParseCellValue(GetHeaderText(j, 0))
 
                                 If DialogService.MessageBoxHelper.GetDataSize(dataFieldRow) = 1 Then
-                                    intval = CByte(_calibrationData.Vettore_default(0, j, t1))
+                                    intval = CByte(VETTORE_VISUALIZZATO.Vettore_default(0, j, t1))
                                     z = myLinearScale.Bintoing_X(intval, DialogService.MessageBoxHelper.GetDataSize(dataFieldRow), CBool(dataFieldRow("Signed")))
                                 Else
-                                    longval = CULng(_calibrationData.Vettore_default(0, j, t1))
+                                    longval = CULng(VETTORE_VISUALIZZATO.Vettore_default(0, j, t1))
                                     z = myLinearScale.Bintoing_X(longval, DialogService.MessageBoxHelper.GetDataSize(dataFieldRow), CBool(dataFieldRow("Signed")))
                                 End If
                                 Dim point As New NDataPoint(y, z)

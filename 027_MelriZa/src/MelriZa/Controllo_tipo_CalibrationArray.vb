@@ -77,7 +77,7 @@ Namespace MelriZa
         Public Tabella_array_bp2() As Byte
         Public Tabella_array_valori() As Byte
 
-        Private ArrayContents As ContenutoArray
+        Private VETTORE_VISUALIZZATO As ContenutoArray
         Private _arrayFlag As Boolean
         Private ImageList As ImageList
         Public Stability As ECTConst.ArrayStabilitylevels
@@ -127,6 +127,7 @@ Namespace MelriZa
 
 #Region "Sezione grafico"
         Private ViewportWidth As Integer
+        Private num_BP_2_step As Integer
         Private ViewportOffset As Integer
         Private ByteBuffer As Byte()
 

@@ -46,7 +46,7 @@ Partial Public Class frmProperties
             ' CurrentCellDirtyStateChanged fires as soon as a cell's content changes, before the
             ' edit is committed. A checkbox or combo change is seen here without waiting for the
             ' user to leave the cell.
-            AddHandler _mainGrid.CurrentCellDirtyStateChanged, AddressOf EmitSelectCell
+            AddHandler _mainGrid.CurrentCellDirtyStateChanged, AddressOf CheckBoxValue_CheckedChanged
             _mainGrid.Name = "MainSettingsGrid"
             _mainGrid.Columns.Clear()
             _mainGrid.Columns.Add("PropertyM", Trim(AppContext.LoadPhrase("frmProp", "COL_PROP", Nothing)))
@@ -215,7 +215,7 @@ Partial Public Class frmProperties
 
             _scalingGrid = New DBDataGridView
             _scalingGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
-            AddHandler _scalingGrid.CurrentCellDirtyStateChanged, AddressOf EmitSelectCell
+            AddHandler _scalingGrid.CurrentCellDirtyStateChanged, AddressOf CheckBoxValue_CheckedChanged
             _scalingGrid.Name = "ScalingGrid"
             _scalingGrid.Columns.Add("PropertyS", Trim(AppContext.LoadPhrase("frmProp", "COL_PROP", Nothing)))
             _scalingGrid.Columns.Add("ButtS", "")
@@ -379,7 +379,7 @@ Partial Public Class frmProperties
             _appearanceGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
 
             'Tabella parametri
-            AddHandler _appearanceGrid.CurrentCellDirtyStateChanged, AddressOf EmitSelectCell
+            AddHandler _appearanceGrid.CurrentCellDirtyStateChanged, AddressOf CheckBoxValue_CheckedChanged
             _appearanceGrid.Name = "LookGrid"
             _appearanceGrid.Columns.Add("PropertyL", Trim(AppContext.LoadPhrase("frmProp", "COL_PROP", Nothing)))
             _appearanceGrid.Columns.Add("ButtL", "")
@@ -552,7 +552,7 @@ Partial Public Class frmProperties
 
             _ledGrid = New DBDataGridView
             _ledGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
-            AddHandler _ledGrid.CurrentCellDirtyStateChanged, AddressOf EmitSelectCell
+            AddHandler _ledGrid.CurrentCellDirtyStateChanged, AddressOf CheckBoxValue_CheckedChanged
             _ledGrid.Name = "LedGrid"
             _ledGrid.Columns.Add("PropertyLed", Trim(AppContext.LoadPhrase("frmProp", "COL_PROP", Nothing)))
             _ledGrid.Columns.Add("ButtLed", "")
@@ -669,7 +669,7 @@ Partial Public Class frmProperties
 
             _limitsGrid = New DBDataGridView
             _limitsGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
-            AddHandler _limitsGrid.CurrentCellDirtyStateChanged, AddressOf EmitSelectCell
+            AddHandler _limitsGrid.CurrentCellDirtyStateChanged, AddressOf CheckBoxValue_CheckedChanged
             _limitsGrid.Name = "GaugeGrid"
             _limitsGrid.Columns.Add("PropertyGauge", Trim(AppContext.LoadPhrase("frmProp", "COL_PROP", Nothing)))
             _limitsGrid.Columns.Add("ButtGauge", "")
@@ -783,7 +783,7 @@ Partial Public Class frmProperties
             _potGrid = New DBDataGridView
             _potGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
 
-            AddHandler _potGrid.CurrentCellDirtyStateChanged, AddressOf EmitSelectCell
+            AddHandler _potGrid.CurrentCellDirtyStateChanged, AddressOf CheckBoxValue_CheckedChanged
             _potGrid.Name = "PotGrid"
             _potGrid.Columns.Add("PropertyPot", Trim(AppContext.LoadPhrase("frmProp", "COL_PROP", Nothing)))
             _potGrid.Columns.Add("ButtPot", "")
@@ -981,7 +981,7 @@ Partial Public Class frmProperties
             _commandGrid = New DBDataGridView
             _commandGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
 
-            AddHandler _commandGrid.CurrentCellDirtyStateChanged, AddressOf EmitSelectCell
+            AddHandler _commandGrid.CurrentCellDirtyStateChanged, AddressOf CheckBoxValue_CheckedChanged
             _commandGrid.Name = "CommandGrid"
             _commandGrid.Columns.Add("PropertyCommand", Trim(AppContext.LoadPhrase("frmProp", "COL_PROP", Nothing)))
             _commandGrid.Columns.Add("ButtM", "")
@@ -1108,7 +1108,7 @@ Partial Public Class frmProperties
 
             _sliderGrid.Font = New Font(Me.Font.FontFamily, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
 
-            AddHandler _sliderGrid.CurrentCellDirtyStateChanged, AddressOf EmitSelectCell
+            AddHandler _sliderGrid.CurrentCellDirtyStateChanged, AddressOf CheckBoxValue_CheckedChanged
             _sliderGrid.Name = "CustomSliderSettingsGrid"
 
             _sliderGrid.Columns.Add("PropertyCommand", Trim(AppContext.LoadPhrase("frmProp", "COL_PROP", Nothing)))
