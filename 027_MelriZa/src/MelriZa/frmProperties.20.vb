@@ -92,7 +92,7 @@ Partial Public Class frmProperties
                                             ' CalibrationMaps. The calibration types also pass the
                                             ' window's current descriptor.
                                             Select Case FormController.ActiveControl.tipo
-                                                Case TipoDisplayEnum.Condition, TipoDisplayEnum.DampedMachineAnalog, TipoDisplayEnum.MeasureMassAnalog, TipoDisplayEnum.UncompensatedMeasureMassAnalogCA
+                                                Case enumDisplayObjectType.TIPO_LED_DI_STATO, enumDisplayObjectType.TIPO_CONTROLLO, enumDisplayObjectType.TIPO_MISURE, enumDisplayObjectType.TIPO_GAUGE
                                                     ' Salvataggio Channel Address and Size in definizione di disposizione (i)
 
                                                     MelriZaCommonModule.ColumnDefinitions(0).Name = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
@@ -102,7 +102,7 @@ Partial Public Class frmProperties
                                                     .ItCanAddressDescriptorAttribute = False
                                                     .SelectedAttributeName = "Channels"
 
-                                                Case TipoDisplayEnum.BiVectorialDisplay
+                                                Case enumDisplayObjectType.TIPO_CALIBRATION_VALUE
                                                     ' Salvataggio Calibrration Values Address and Size in definizione di disposizione (i)
 
                                                     MelriZaCommonModule.ColumnDefinitions(0).Name = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
@@ -113,7 +113,7 @@ Partial Public Class frmProperties
                                                     .SelectedDescriptor = MelriZaCommonModule.FormStates(FormController.ActiveControl.windowindex).Base.Descriptor
                                                     .SelectedAttributeName = "CalibrationValues"
 
-                                                Case TipoDisplayEnum.TridimensionalBiVectorialDisplay
+                                                Case enumDisplayObjectType.TIPO_CALIBRATION_CURVE
 
                                                     MelriZaCommonModule.ColumnDefinitions(0).Name = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
                                                     MelriZaCommonModule.ColumnDefinitions(0).Alignment = FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex
@@ -123,7 +123,7 @@ Partial Public Class frmProperties
                                                     .SelectedDescriptor = MelriZaCommonModule.FormStates(FormController.ActiveControl.windowindex).Base.Descriptor
                                                     .SelectedAttributeName = "CalibrationCurves"
 
-                                                Case TipoDisplayEnum.TridimensionalMapDisplay
+                                                Case enumDisplayObjectType.TIPO_CALIBRATION_MAP
 
                                                     MelriZaCommonModule.ColumnDefinitions(0).Name = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName
                                                     MelriZaCommonModule.ColumnDefinitions(0).Alignment = FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex
@@ -176,9 +176,9 @@ Partial Public Class frmProperties
                                             End Select
                                         End If
 
-                                        ' Only DampedMachineAnalog allows a descriptor property to
+                                        ' Only the potentiometer allows a descriptor property to
                                         ' be addressed.
-                                        .AddressableDescriptorProperty = (FormController.ActiveControl.tipo = TipoDisplayEnum.DampedMachineAnalog)
+                                        .AddressableDescriptorProperty = (FormController.ActiveControl.tipo = enumDisplayObjectType.TIPO_CONTROLLO)
                                     End With
 
                                     ' These snapshots are compared after the dialog to decide
@@ -300,7 +300,7 @@ Partial Public Class frmProperties
 
                                             Select Case FormController.ActiveControl.tipo
 
-                                                Case TipoDisplayEnum.Condition, TipoDisplayEnum.DampedMachineAnalog, TipoDisplayEnum.MeasureMassAnalog, TipoDisplayEnum.UncompensatedMeasureMassAnalogCA, TipoDisplayEnum.BiVectorialDisplay, TipoDisplayEnum.TridimensionalBiVectorialDisplay, TipoDisplayEnum.TridimensionalMapDisplay
+                                                Case enumDisplayObjectType.TIPO_LED_DI_STATO, enumDisplayObjectType.TIPO_CONTROLLO, enumDisplayObjectType.TIPO_MISURE, enumDisplayObjectType.TIPO_GAUGE, enumDisplayObjectType.TIPO_CALIBRATION_VALUE, enumDisplayObjectType.TIPO_CALIBRATION_CURVE, enumDisplayObjectType.TIPO_CALIBRATION_MAP
 
                                                     ' Salvataggio Channel Address and Size in definizione di disposizione (i)
                                                     FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName = MelriZaCommonModule.ColumnDefinitions(0).Name
@@ -314,9 +314,9 @@ Partial Public Class frmProperties
                                                     MelriZaCommonModule.ItemControllers(DevIndex).GetAlternateDbFromLinkedDb(FormController.ActiveControl)
 
                                                     Aggiorna_interfaccia_properties_da_controdamodificare(DevIndex, False)
-                                                    ' DampedMachineAnalog also reloads its correction
+                                                    ' The potentiometer also reloads its correction
                                                     ' settings, because its descriptor can be addressed.
-                                                    If FormController.ActiveControl.tipo = TipoDisplayEnum.DampedMachineAnalog Then
+                                                    If FormController.ActiveControl.tipo = enumDisplayObjectType.TIPO_CONTROLLO Then
                                                         RicaricaImpostazioniDicorrezionedaDtbesettaVisibilityTipoCorrezione(True, FormController.ActiveControl)
                                                     End If
 

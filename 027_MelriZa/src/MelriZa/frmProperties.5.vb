@@ -38,13 +38,13 @@ Partial Public Class frmProperties
         Dim valchangesignaling As Short = 0 'SERVE PER DETERMINARE SE C'è UN CAMBIAMENTO NELLA FINESTRA PRIMA DI SALVARE
         'a seconda della tipologia di elemento
         Select Case FormController.ActiveControl.tipo
-            Case temptipo.Led
+            Case enumDisplayObjectType.TIPO_TESTO
                 Verifica_CustomTitle()
                 Verifica_CustomFont()
                 Verifica_ValueForeColor()
                 Verifica_ValueBackColor()
 
-            Case temptipo.gauge
+            Case enumDisplayObjectType.TIPO_MISURE
                 Verifica_Dtb()
                 ' Channel, alignment, title and description are read only in edit mode 1. In any
                 ' other mode those rows are ignored.
@@ -120,7 +120,7 @@ Partial Public Class frmProperties
                 RegolaVisibilityCampiCustomSliderInBaseAAbilitazioneGestionePersonalizzata()
 
 
-            Case temptipo.DisplayCustom
+            Case enumDisplayObjectType.TIPO_INDIRIZZO_MEMORIA
 
                 Verifica_Dtb()
                 Dim calcolatoconversiondisplaycustom As Integer
@@ -203,7 +203,7 @@ Partial Public Class frmProperties
                 ' comparison.
                 _hasChanges = True
 
-            Case temptipo.DumpMemoria
+            Case enumDisplayObjectType.TIPO_MEMORY_DUMP
 
                 Verifica_Dtb()
 
@@ -233,10 +233,8 @@ Partial Public Class frmProperties
 
                 _hasChanges = True
 
-            ' Shapes and links have no grid values to apply here.
-            Case temptipo.Line, temptipo.Rectangle, temptipo.Ellipse, temptipo.Arrow, temptipo.Link, temptipo.TextLink
 
-            Case temptipo.StatusLed
+            Case enumDisplayObjectType.TIPO_LED_DI_STATO
 
                 Verifica_Dtb()
 
@@ -521,7 +519,7 @@ Partial Public Class frmProperties
                     RegolaVisibilityCampiCustomInBaseAPropertyAlignToDB()
 
                 End If
-            Case temptipo.lineargauge
+            Case enumDisplayObjectType.TIPO_GAUGE
 
                 Verifica_Dtb()
 
@@ -701,7 +699,7 @@ Partial Public Class frmProperties
                 RegolaVisibilityCampiCustomInBaseAPropertyAlignToDB()
 
 
-            Case temptipo.CustomControl
+            Case enumDisplayObjectType.TIPO_CONTROLLO
 
 
                 Verifica_Dtb()
@@ -945,7 +943,7 @@ Partial Public Class frmProperties
 
             ' For charts only the database entry is read here, and the channel is also read in
             ' edit mode 1.
-            Case temptipo.Chart, temptipo.ChartBar, temptipo.ChartTrend
+            Case TalvaLor.MiscEnum.TipoControllo.Grafico
 
                 Verifica_Dtb()
                 If MelriZaCommonModule.ItemControllers(finestra).GetEditMode() = 1 Then
