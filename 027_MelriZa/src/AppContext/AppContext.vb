@@ -15,6 +15,8 @@ Module AppContext
     Public DeviceCatalog As New EvmeLor()
     Public AlterDeviceMode As EvmeLor.AlterDeviceEnum
     Public Devices As List(Of ECTServerNode)
+    ''' <summary>The program's own settings (ELVENO Technology\ECT\MelriZa\MelriZa.MDBX in the user's data folder), as the other tools keep theirs.</summary>
+    Public GeneralSettings As New CalneZa.ECTGPSettings(Environment.SpecialFolder.ApplicationData, "MelriZa")
 
     ''' <summary>The menu texts and messages (lang\MelriZa.SDBX).</summary>
     Public LanguageData As New DataSet

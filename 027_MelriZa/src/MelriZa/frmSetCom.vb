@@ -130,28 +130,28 @@ Public Class frmSetCom
         '------------------------------------------
         Dim prevval As Double
         '------------------------------------------
-        AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("SerialPortAddress", New JalroTec(MelriZaCommonModule.ComPort.ToString))
+        AppContext.AppContext.GeneralSettings.SetGeneralSetting("SerialPortAddress", New JalroTec(MelriZaCommonModule.ComPort.ToString))
         ' The port and baud indexes already sit in AppData from the change handlers. Here all four
         ' are stored as the general settings that the cancel path reads back.
-        AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("SerialPortBaudRate", New JalroTec(MelriZaCommonModule.BaudRate.ToString))
-        AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("ASAPSerialPortAddress", New JalroTec(MelriZaCommonModule.AsapComPort.ToString))
-        AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("ASAPSerialPortBaudRate", New JalroTec(MelriZaCommonModule.AsapBaudRate.ToString))
+        AppContext.AppContext.GeneralSettings.SetGeneralSetting("SerialPortBaudRate", New JalroTec(MelriZaCommonModule.BaudRate.ToString))
+        AppContext.AppContext.GeneralSettings.SetGeneralSetting("ASAPSerialPortAddress", New JalroTec(MelriZaCommonModule.AsapComPort.ToString))
+        AppContext.AppContext.GeneralSettings.SetGeneralSetting("ASAPSerialPortBaudRate", New JalroTec(MelriZaCommonModule.AsapBaudRate.ToString))
         MelriZaCommonModule.LearnEnabled = BoolToInt01(learnEnable.Checked)
         AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Learn", "Enabled", MelriZaCommonModule.LearnEnabled, False, False)
         RuntimeOptions.LOG_SAVE_CUSTOM = CustomLogSaveCheck.Checked
         RuntimeOptions.CancellaChannelsTagNotInRecording = RemoveDuplicateChannelsFromRecordingCheck.Checked
         If RuntimeOptions.LOG_SAVE_CUSTOM Then
-            AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("CustomLogFileName", New JalroTec(Boolean.TrueString))
+            AppContext.AppContext.GeneralSettings.SetGeneralSetting("CustomLogFileName", New JalroTec(Boolean.TrueString))
         Else
-            AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("CustomLogFileName", New JalroTec(Boolean.FalseString))
+            AppContext.AppContext.GeneralSettings.SetGeneralSetting("CustomLogFileName", New JalroTec(Boolean.FalseString))
         End If
         If RuntimeOptions.CancellaChannelsTagNotInRecording Then
-            AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("RemoveDuplicateChannelsFromRecording", New JalroTec(Boolean.TrueString))
+            AppContext.AppContext.GeneralSettings.SetGeneralSetting("RemoveDuplicateChannelsFromRecording", New JalroTec(Boolean.TrueString))
         Else
-            AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("RemoveDuplicateChannelsFromRecording", New JalroTec(Boolean.FalseString))
+            AppContext.AppContext.GeneralSettings.SetGeneralSetting("RemoveDuplicateChannelsFromRecording", New JalroTec(Boolean.FalseString))
         End If
         RuntimeOptions.ASYNC_ENA = AsyncCheck.Checked
-        If RuntimeOptions.ASYNC_ENA Then AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("Async", New JalroTec(Boolean.TrueString)) Else AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("Async", New JalroTec(Boolean.FalseString))
+        If RuntimeOptions.ASYNC_ENA Then AppContext.AppContext.GeneralSettings.SetGeneralSetting("Async", New JalroTec(Boolean.TrueString)) Else AppContext.AppContext.GeneralSettings.SetGeneralSetting("Async", New JalroTec(Boolean.FalseString))
 
         MelriZaCommonModule.DisplayPreviewEnable = BoolToInt01(DisplayPreviewEnable.Checked)
         AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "DisplayPreviewImage", "Enabled", MelriZaCommonModule.DisplayPreviewEnable, False, False)
@@ -219,9 +219,9 @@ Public Class frmSetCom
 
         MelriZaCommonModule.SerialPortsEnable = EnableSerialPorts.Checked
         If MelriZaCommonModule.SerialPortsEnable Then
-            AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("SerialPortsEnable", New JalroTec(Boolean.TrueString))
+            AppContext.AppContext.GeneralSettings.SetGeneralSetting("SerialPortsEnable", New JalroTec(Boolean.TrueString))
         Else
-            AppContext.AppContext.RemoteDeviceManager.SetGeneralSetting("SerialPortsEnable", New JalroTec(Boolean.FalseString))
+            AppContext.AppContext.GeneralSettings.SetGeneralSetting("SerialPortsEnable", New JalroTec(Boolean.FalseString))
         End If
 
         ' 1 stores TCP and 0 stores serial, the same mapping the load code uses to check the radio
@@ -281,10 +281,10 @@ Public Class frmSetCom
 
         ' TryParse leaves 0 when a setting is missing or not numeric, so a bad stored value
         ' restores index 0.
-        Integer.TryParse(AppContext.AppContext.RemoteDeviceManager.GetGeneralSetting("SerialPortAddress", "0").settingValue, existcom)
-        Integer.TryParse(AppContext.AppContext.RemoteDeviceManager.GetGeneralSetting("SerialPortBaudRate", "0").settingValue, existbaud)
-        Integer.TryParse(AppContext.AppContext.RemoteDeviceManager.GetGeneralSetting("ASAPSerialPortAddress", "0").settingValue, asapexistcom)
-        Integer.TryParse(AppContext.AppContext.RemoteDeviceManager.GetGeneralSetting("ASAPSerialPortBaudRate", "0").settingValue, asapexistbaud)
+        Integer.TryParse(AppContext.AppContext.GeneralSettings.GetGeneralSetting("SerialPortAddress", "0").settingValue, existcom)
+        Integer.TryParse(AppContext.AppContext.GeneralSettings.GetGeneralSetting("SerialPortBaudRate", "0").settingValue, existbaud)
+        Integer.TryParse(AppContext.AppContext.GeneralSettings.GetGeneralSetting("ASAPSerialPortAddress", "0").settingValue, asapexistcom)
+        Integer.TryParse(AppContext.AppContext.GeneralSettings.GetGeneralSetting("ASAPSerialPortBaudRate", "0").settingValue, asapexistbaud)
         'rollback dei radio button eventualmente utilizzati
         MelriZaCommonModule.ComPort = existcom
         MelriZaCommonModule.BaudRate = existbaud

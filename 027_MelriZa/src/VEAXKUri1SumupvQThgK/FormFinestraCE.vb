@@ -247,12 +247,12 @@ Partial Friend Class DisplayController
                 ToggleEditMode()
             End If
 
-            FrontPictureBox.Left = CalibrationTools.HookConfig.AreaLeft
-            FrontPictureBox.Top = CalibrationTools.HookConfig.AreaTop
-            ' Overlay size comes from the hook rectangle. For example, AreaLeft 10 and AreaRight
+            FrontPictureBox.Left = CalibrationTools.HookConfig.minx
+            FrontPictureBox.Top = CalibrationTools.HookConfig.miny
+            ' Overlay size comes from the hook rectangle. For example, minx 10 and maxx
             ' 110 give a width of 100.
-            FrontPictureBox.Width = CalibrationTools.HookConfig.AreaRight - CalibrationTools.HookConfig.AreaLeft
-            FrontPictureBox.Height = CalibrationTools.HookConfig.AreaBottom - CalibrationTools.HookConfig.AreaTop
+            FrontPictureBox.Width = CalibrationTools.HookConfig.maxx - CalibrationTools.HookConfig.minx
+            FrontPictureBox.Height = CalibrationTools.HookConfig.maxy - CalibrationTools.HookConfig.miny
             SetFrontPictureVisible(True)
 
         ElseIf CountSelected() > 0 Then
