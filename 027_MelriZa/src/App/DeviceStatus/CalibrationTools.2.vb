@@ -1512,7 +1512,7 @@ Partial Module CalibrationTools
                 ctrl = New CtrlWinClass With {.MyKeyInCollection = controlKey, .windowindex = winIndex, .tipo = 1, .ID = controlId}
                 ctrl.DbMisBasePuro_set("")
 
-                ReadCommonValues(textRow, ctrl)
+                ReadPositionValues(textRow, ctrl)
 
                 ctrl.CustomTitle = CStr(textRow("CustomTitle"))
                 ReadValueStyle(textRow, ctrl)
@@ -1538,7 +1538,7 @@ Partial Module CalibrationTools
                 ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = 0
                 ctrl.AlignToDB = CBool(valueRow("AlignToDB"))
 
-                ReadCommonValues(valueRow, ctrl)
+                ReadPositionValues(valueRow, ctrl)
                 ReadValueStyle(valueRow, ctrl)
                 ReadTitleColors(valueRow, ctrl)
                 ReadTitleLayoutValues(valueRow, ctrl)
@@ -1571,7 +1571,7 @@ Partial Module CalibrationTools
                     GoTo UscitaDalloAperturaDb
                 End If
 
-                ReadCommonValues(memoryAddressRow, ctrl)
+                ReadPositionValues(memoryAddressRow, ctrl)
                 ReadValueStyle(memoryAddressRow, ctrl)
                 ReadTitleColors(memoryAddressRow, ctrl)
                 ReadTitleLayoutValues(memoryAddressRow, ctrl)
@@ -1611,7 +1611,7 @@ Partial Module CalibrationTools
                     Case 1 : ctrl.EsponenteBase2NByteMemDumpRiga = 0 'Potrebbe non visualizzare una linea intera
                 End Select
 
-                ReadCommonValues(memoryViewRow, ctrl)
+                ReadPositionValues(memoryViewRow, ctrl)
                 ReadValueStyle(memoryViewRow, ctrl)
                 ReadTitleColors(memoryViewRow, ctrl)
 
@@ -1644,7 +1644,7 @@ Partial Module CalibrationTools
                 ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = 0
                 ctrl.AlignToDB = CBool(ledRow("AlignToDB"))
 
-                ReadCommonValues(ledRow, ctrl)
+                ReadPositionValues(ledRow, ctrl)
                 ReadCustomValues(ledRow, ctrl)
                 ReadLedValues(ledRow, ctrl)
 
@@ -1677,7 +1677,7 @@ Partial Module CalibrationTools
                 ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = 0
                 ctrl.AlignToDB = CBool(gaugeRow("AlignToDB"))
 
-                ReadCommonValues(gaugeRow, ctrl)
+                ReadPositionValues(gaugeRow, ctrl)
                 ReadCustomValues(gaugeRow, ctrl)
                 ReadGaugeValues(gaugeRow, ctrl)
 
@@ -1706,7 +1706,7 @@ Partial Module CalibrationTools
                 ctrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = 0
                 ctrl.AlignToDB = CBool(sliderRow("AlignToDB"))
 
-                ReadCommonValues(sliderRow, ctrl)
+                ReadPositionValues(sliderRow, ctrl)
                 ReadValueStyle(sliderRow, ctrl)
                 ReadTitleColors(sliderRow, ctrl)
                 ReadCustomValues(sliderRow, ctrl)

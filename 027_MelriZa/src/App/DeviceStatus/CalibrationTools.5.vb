@@ -217,7 +217,7 @@ Namespace App.DeviceStatus
                 RequestedSamplingRatesText = ""
             Else
                 tmpSampling.Sort()
-                RequestedSamplingRatesText = " (" & GetTraduzione("frmMDI", "REQUESTEDSAMPLINGRATES", Nothing)
+                RequestedSamplingRatesText = " (" & AppContext.AppContext.LoadPhrase("frmMDI", "REQUESTEDSAMPLINGRATES", Nothing)
                 For Each Sampl As Double In tmpSampling
                     ' Each rate gets a trailing ";" separator.
                     RequestedSamplingRatesText = RequestedSamplingRatesText & " " & NUM_to_STRINGA_decimali_significativi(Sampl, 2, ".") & ";"
@@ -280,7 +280,7 @@ Namespace App.DeviceStatus
 
                     Select Case tmpStato
                         Case 1
-                            Dim tmpText As String = GetTraduzione(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " On"
+                            Dim tmpText As String = AppContext.AppContext.LoadPhrase(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " On"
 
                             ' Text and image are written only when the text differs, so an
                             ' unchanged state does not reassign the toolbar item. The image always
@@ -298,7 +298,7 @@ Namespace App.DeviceStatus
                             End If
 
                         Case 2
-                            Dim tmpText As String = GetTraduzione(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " Off"
+                            Dim tmpText As String = AppContext.AppContext.LoadPhrase(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " Off"
 
                             If AppContext.AppContext.MainForm.CheckLearn.Text <> tmpText Then
                                 AppContext.AppContext.MainForm.CheckLearn.Text = tmpText
@@ -319,7 +319,7 @@ Namespace App.DeviceStatus
                                 If NumStates = 1 Then
                                     Dim tmpText As String
 
-                                    tmpText = GetTraduzione(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " def.(On)"
+                                    tmpText = AppContext.AppContext.LoadPhrase(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " def.(On)"
 
                                     If AppContext.AppContext.MainForm.CheckLearn.Text <> tmpText Then
                                         AppContext.AppContext.MainForm.CheckLearn.Text = tmpText
@@ -335,7 +335,7 @@ Namespace App.DeviceStatus
                                 Else
                                     Dim tmpText As String
 
-                                    tmpText = GetTraduzione(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " def.(Off)"
+                                    tmpText = AppContext.AppContext.LoadPhrase(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " def.(Off)"
 
                                     If AppContext.AppContext.MainForm.CheckLearn.Text <> tmpText Then
                                         AppContext.AppContext.MainForm.CheckLearn.Text = tmpText
@@ -352,7 +352,7 @@ Namespace App.DeviceStatus
                             Else
                                 ' A transparent default cannot be resolved, so it is shown with
                                 ' question marks.
-                                Dim tmpText As String = GetTraduzione(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " def.(???)"
+                                Dim tmpText As String = AppContext.AppContext.LoadPhrase(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " def.(???)"
 
                                 If AppContext.AppContext.MainForm.CheckLearn.Text <> tmpText Then
                                     AppContext.AppContext.MainForm.CheckLearn.Text = tmpText
@@ -412,7 +412,7 @@ Namespace App.DeviceStatus
                     Select Case StCode
                         ' Here 0 maps to On and 1 to Off, the reverse of the learn state codes.
                         Case 0
-                            Dim tmpText As String = GetTraduzione(FrmMDI.Name, "BUTTON_ENGINE", Nothing) & " On"
+                            Dim tmpText As String = AppContext.AppContext.LoadPhrase(FrmMDI.Name, "BUTTON_ENGINE", Nothing) & " On"
 
                             If AppContext.AppContext.MainForm.Engine.Text <> tmpText Then
                                 AppContext.AppContext.MainForm.Engine.Text = tmpText
@@ -427,7 +427,7 @@ Namespace App.DeviceStatus
                             End If
 
                         Case 1
-                            Dim tmpText As String = GetTraduzione(FrmMDI.Name, "BUTTON_ENGINE", Nothing) & " Off"
+                            Dim tmpText As String = AppContext.AppContext.LoadPhrase(FrmMDI.Name, "BUTTON_ENGINE", Nothing) & " Off"
 
                             If AppContext.AppContext.MainForm.Engine.Text <> tmpText Then
                                 AppContext.AppContext.MainForm.Engine.Text = tmpText
