@@ -150,8 +150,8 @@ Public Class frmSetCom
         Else
             AppContext.AppContext.GeneralSettings.SetGeneralSetting("RemoveDuplicateChannelsFromRecording", New JalroTec(Boolean.FalseString))
         End If
-        RuntimeOptions.ASYNC_ENA = AsyncCheck.Checked
-        If RuntimeOptions.ASYNC_ENA Then AppContext.AppContext.GeneralSettings.SetGeneralSetting("Async", New JalroTec(Boolean.TrueString)) Else AppContext.AppContext.GeneralSettings.SetGeneralSetting("Async", New JalroTec(Boolean.FalseString))
+        ApplicationRuntime.PollingModule.UseAsyncReads = AsyncCheck.Checked
+        If ApplicationRuntime.PollingModule.UseAsyncReads Then AppContext.AppContext.GeneralSettings.SetGeneralSetting("Async", New JalroTec(Boolean.TrueString)) Else AppContext.AppContext.GeneralSettings.SetGeneralSetting("Async", New JalroTec(Boolean.FalseString))
 
         MelriZaCommonModule.DisplayPreviewEnable = BoolToInt01(DisplayPreviewEnable.Checked)
         AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "DisplayPreviewImage", "Enabled", MelriZaCommonModule.DisplayPreviewEnable, False, False)
@@ -346,7 +346,7 @@ Public Class frmSetCom
         If MelriZaCommonModule.SliderValueMaxChangeStep < 1 Then MelriZaCommonModule.SliderValueMaxChangeStep = 1
         If MelriZaCommonModule.SliderValueMaxChangeStep > 100 Then MelriZaCommonModule.SliderValueMaxChangeStep = 100
         MaxModPerc.Value = MelriZaCommonModule.SliderValueMaxChangeStep
-        AsyncCheck.Checked = RuntimeOptions.ASYNC_ENA
+        AsyncCheck.Checked = ApplicationRuntime.PollingModule.UseAsyncReads
         CustomLogSaveCheck.Checked = RuntimeOptions.LOG_SAVE_CUSTOM
         RemoveDuplicateChannelsFromRecordingCheck.Checked = RuntimeOptions.CancellaChannelsTagNotInRecording
         QuickPropertyAccess.Checked = (MelriZaCommonModule.QuickPropertyAccessEnabled = 1)

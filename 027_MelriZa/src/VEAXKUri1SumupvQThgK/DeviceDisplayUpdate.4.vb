@@ -527,14 +527,14 @@ Partial Friend Class DisplayController
                                             ' BitIndex 3 and value 12: 12 And 8 = 8, so the LED is
                                             ' on.
                                             If (CULng(dbl_valore_letto) And CULng(2 ^ CtrlMsg.BitIndex)) = CULng(2 ^ CtrlMsg.BitIndex) Then
-                                                Assegna_best_switchclick(CtrlMsg, CtrlMsg.LedColorID)
+                                                SetLedColor(CtrlMsg, CtrlMsg.LedColorID)
                                                 SetLedOn(CtrlMsg)
                                             Else
-                                                Assegna_best_switchclick(CtrlMsg, CtrlMsg.LedColorID)
+                                                SetLedColor(CtrlMsg, CtrlMsg.LedColorID)
                                                 SetLedOff(CtrlMsg)
                                             End If
                                         Else
-                                            Assegna_best_switchclick(CtrlMsg, CtrlMsg.LedColorID)
+                                            SetLedColor(CtrlMsg, CtrlMsg.LedColorID)
                                             SetLedOff(CtrlMsg)
                                         End If
 
@@ -556,14 +556,14 @@ Partial Friend Class DisplayController
                                             ' B0 is the inverse of B1: it lights when the bit is
                                             ' clear, and a value of 0 also lights it.
                                             If (CULng(dbl_valore_letto) And CULng(2 ^ CtrlMsg.BitIndex)) = 0 Then
-                                                Assegna_best_switchclick(CtrlMsg, CtrlMsg.LedColorID)
+                                                SetLedColor(CtrlMsg, CtrlMsg.LedColorID)
                                                 SetLedOn(CtrlMsg)
                                             Else
-                                                Assegna_best_switchclick(CtrlMsg, CtrlMsg.LedColorID)
+                                                SetLedColor(CtrlMsg, CtrlMsg.LedColorID)
                                                 SetLedOff(CtrlMsg)
                                             End If
                                         Else
-                                            Assegna_best_switchclick(CtrlMsg, CtrlMsg.LedColorID)
+                                            SetLedColor(CtrlMsg, CtrlMsg.LedColorID)
                                             SetLedOn(CtrlMsg)
                                         End If
                                     Else
@@ -573,14 +573,14 @@ Partial Friend Class DisplayController
                                         ' limit's bound flag is set.
                                         If CtrlMsg.LedLimMinIng < CtrlMsg.LedLimMaxIng Then
                                             If (dbl_valore_letto < CtrlMsg.LedLimMinIng Or dbl_valore_letto > CtrlMsg.LedLimMaxIng) Then
-                                                Assegna_best_switchclick(CtrlMsg, CtrlMsg.LedColorID)
+                                                SetLedColor(CtrlMsg, CtrlMsg.LedColorID)
                                                 SetLedOn(CtrlMsg)
                                             Else
                                                 If (dbl_valore_letto = CtrlMsg.LedLimMinIng And CtrlMsg.LowerBound = True) Or (dbl_valore_letto = CtrlMsg.LedLimMaxIng And CtrlMsg.UpperBound = True) Then
-                                                    Assegna_best_switchclick(CtrlMsg, CtrlMsg.LedColorID)
+                                                    SetLedColor(CtrlMsg, CtrlMsg.LedColorID)
                                                     SetLedOn(CtrlMsg)
                                                 Else
-                                                    Assegna_best_switchclick(CtrlMsg, CtrlMsg.LedColorID)
+                                                    SetLedColor(CtrlMsg, CtrlMsg.LedColorID)
                                                     SetLedOff(CtrlMsg)
                                                 End If
                                             End If
@@ -591,14 +591,14 @@ Partial Friend Class DisplayController
                                             ' LedLimMinIng. When min = max, only the equality
                                             ' tests can light it.
                                             If (dbl_valore_letto < CtrlMsg.LedLimMinIng And dbl_valore_letto > CtrlMsg.LedLimMaxIng) Then
-                                                Assegna_best_switchclick(CtrlMsg, CtrlMsg.LedColorID)
+                                                SetLedColor(CtrlMsg, CtrlMsg.LedColorID)
                                                 SetLedOn(CtrlMsg)
                                             Else
                                                 If (dbl_valore_letto = CtrlMsg.LedLimMaxIng And CtrlMsg.LowerBound = True) Or (dbl_valore_letto = CtrlMsg.LedLimMinIng And CtrlMsg.UpperBound = True) Then
-                                                    Assegna_best_switchclick(CtrlMsg, CtrlMsg.LedColorID)
+                                                    SetLedColor(CtrlMsg, CtrlMsg.LedColorID)
                                                     SetLedOn(CtrlMsg)
                                                 Else
-                                                    Assegna_best_switchclick(CtrlMsg, CtrlMsg.LedColorID)
+                                                    SetLedColor(CtrlMsg, CtrlMsg.LedColorID)
                                                     SetLedOff(CtrlMsg)
                                                 End If
                                             End If

@@ -138,7 +138,7 @@ Partial Friend Class DisplayController
 
         Else
             Dim ItemInCollection As CtrlWinClass = CtrlItem
-            Call DoubleClickOperation(ItemInCollection)
+            Call SelectControl(ItemInCollection)
         End If
 
     End Sub
@@ -185,10 +185,10 @@ Partial Friend Class DisplayController
         CtrlItem = CalibrationTools.FindControlByKey(KeyofMySender, TempExists)
         If e.Button = Windows.Forms.MouseButtons.Right Then
 
-            ' When nothing is selected, a right press first runs DoubleClickOperation on the
+            ' When nothing is selected, a right press first runs SelectControl on the
             ' pressed control and then raises the menu.
             If CountSelected() = 0 Then
-                Call DoubleClickOperation(CtrlItem)
+                Call SelectControl(CtrlItem)
             End If
 
             Dim locControl As Control
@@ -206,10 +206,10 @@ Partial Friend Class DisplayController
             End If
         Else
             ' Windows Forms raises MouseDown before Click, so a left press runs
-            ' DoubleClickOperation here and then LeftClickMouseOperation in the matching Click
+            ' SelectControl here and then LeftClickMouseOperation in the matching Click
             ' handler.
             Dim ItemInCollection As CtrlWinClass = CtrlItem
-            Call DoubleClickOperation(ItemInCollection)
+            Call SelectControl(ItemInCollection)
         End If
 
     End Sub
@@ -233,7 +233,7 @@ Partial Friend Class DisplayController
             ' Uses the same right-press rule as HandlePotentiometerMouseDown: select if nothing is
             ' selected, then show the menu only if the control is found.
             If CountSelected() = 0 Then
-                Call DoubleClickOperation(CtrlItem)
+                Call SelectControl(CtrlItem)
             End If
             Dim locControl As Control
             locControl = New Control
@@ -246,7 +246,7 @@ Partial Friend Class DisplayController
             End If
         Else
             Dim ItemInCollection As CtrlWinClass = CtrlItem
-            Call DoubleClickOperation(ItemInCollection)
+            Call SelectControl(ItemInCollection)
         End If
 
     End Sub
@@ -264,7 +264,7 @@ Partial Friend Class DisplayController
         If e.Button = Windows.Forms.MouseButtons.Right Then
             ' Uses the same right-press rule as HandlePotentiometerMouseDown.
             If CountSelected() = 0 Then
-                Call DoubleClickOperation(CtrlItem)
+                Call SelectControl(CtrlItem)
             End If
             Dim locControl As Control
             locControl = New Control
@@ -277,7 +277,7 @@ Partial Friend Class DisplayController
             End If
         Else
             Dim ItemInCollection As CtrlWinClass = CtrlItem
-            Call DoubleClickOperation(ItemInCollection)
+            Call SelectControl(ItemInCollection)
         End If
 
     End Sub
@@ -301,7 +301,7 @@ Partial Friend Class DisplayController
         If e.Button = Windows.Forms.MouseButtons.Right Then
             ' Uses the same right-press rule as HandlePotentiometerMouseDown.
             If CountSelected() = 0 Then
-                Call DoubleClickOperation(CtrlItem)
+                Call SelectControl(CtrlItem)
             End If
             Dim locControl As Control
             locControl = New Control
@@ -314,7 +314,7 @@ Partial Friend Class DisplayController
             End If
         Else
             Dim ItemInCollection As CtrlWinClass = CtrlItem
-            Call DoubleClickOperation(ItemInCollection)
+            Call SelectControl(ItemInCollection)
         End If
     End Sub
 

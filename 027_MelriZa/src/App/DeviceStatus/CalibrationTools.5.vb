@@ -153,7 +153,7 @@ Namespace App.DeviceStatus
                         For Each Ctrl As CtrlWinClass In MelriZaCommonModule.ControlCache(i).Values
                             If Ctrl.CtrlAggiornabile Then
                                 Select Case Ctrl.tipo
-                                    Case UC_type._2INOUTIO, UC_type._2INOUTV0_V10, UC_type._3INOUTV0_V10, UC_type._4INOUT_PH_EC, UC_type._2INOUTI420, UC_type._4INOUTPH_V2, UC_type._BLTROB, UC_type._OPTRH, UC_type._OPTRHTLISC, UC_type._ROBTOUCH_CO2
+                                    Case MelriZa.enumDisplayObjectType.TIPO_MISURE, MelriZa.enumDisplayObjectType.TIPO_TESTO, MelriZa.enumDisplayObjectType.TIPO_LED_DI_STATO, MelriZa.enumDisplayObjectType.TIPO_GAUGE, MelriZa.enumDisplayObjectType.TIPO_CONTROLLO, MelriZa.enumDisplayObjectType.TIPO_INDIRIZZO_MEMORIA, MelriZa.enumDisplayObjectType.TIPO_MEMORY_DUMP, MelriZa.enumDisplayObjectType.TIPO_CALIBRATION_VALUE, MelriZa.enumDisplayObjectType.TIPO_CALIBRATION_CURVE, MelriZa.enumDisplayObjectType.TIPO_CALIBRATION_MAP
                                         Return True
                                 End Select
                             End If
@@ -164,6 +164,9 @@ Namespace App.DeviceStatus
 
             Return False
         End Function
+
+        ''' <summary>The requested sampling rates as the main window shows them, " (text rate rate ...)" or "".</summary>
+        Public RequestedSamplingRatesText As String = ""
 
         ''' <summary>
         ''' Collects one rate in samples per second for each distinct setting among the listed
@@ -179,7 +182,7 @@ Namespace App.DeviceStatus
                         For Each Ctrl As CtrlWinClass In MelriZaCommonModule.ControlCache(i).Values
                             If Ctrl.CtrlAggiornabile Then
                                 Select Case Ctrl.tipo
-                                    Case UC_type._2INOUTIO, UC_type._2INOUTV0_V10, UC_type._3INOUTV0_V10, UC_type._4INOUT_PH_EC, UC_type._2INOUTI420, UC_type._4INOUTPH_V2, UC_type._BLTROB, UC_type._OPTRH, UC_type._OPTRHTLISC, UC_type._ROBTOUCH_CO2
+                                    Case MelriZa.enumDisplayObjectType.TIPO_MISURE, MelriZa.enumDisplayObjectType.TIPO_TESTO, MelriZa.enumDisplayObjectType.TIPO_LED_DI_STATO, MelriZa.enumDisplayObjectType.TIPO_GAUGE, MelriZa.enumDisplayObjectType.TIPO_CONTROLLO, MelriZa.enumDisplayObjectType.TIPO_INDIRIZZO_MEMORIA, MelriZa.enumDisplayObjectType.TIPO_MEMORY_DUMP, MelriZa.enumDisplayObjectType.TIPO_CALIBRATION_VALUE, MelriZa.enumDisplayObjectType.TIPO_CALIBRATION_CURVE, MelriZa.enumDisplayObjectType.TIPO_CALIBRATION_MAP
                                         If Ctrl.SamplingType = CalneZa.ECTConst.SamplingTypes.AllEvents Then
                                             ' AllEvents adds no number, only the " oo" marker at
                                             ' the end. If every control uses AllEvents, the list
