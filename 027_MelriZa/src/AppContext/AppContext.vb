@@ -26,6 +26,14 @@ Module AppContext
         Return CalneZa.EvneZa.GetMenuItem(LanguageData, form, MelriZaCommonModule.OperatorName, ID, ID, arg)
     End Function
 
+    ''' <summary>A message in the main window's status bar (SBL_Message); ClearStatusText empties it.</summary>
+    Public Sub SetStatusText(ByVal text As String)
+        If MainForm IsNot Nothing Then MainForm.SBL_Message.Text = text
+    End Sub
+    Public Sub ClearStatusText()
+        SetStatusText("")
+    End Sub
+
     ''' <summary>The screen's scale against the pages' design (positions are stored divided by it).</summary>
     Public ScaleX As Double = 1
     Public ScaleY As Double = 1

@@ -849,16 +849,16 @@ Module WorkspaceModule
                             xBar.Visible = True
                             xBar.RecalcLayout()
                             xBar.Refresh()
-                            MelriZaCommonModule.ItemControllers(j).SetVisible(True)
+                            MelriZaCommonModule.ItemControllers(j).Shown = True
                             MelriZaCommonModule.ItemControllers(j).SetActive(True)
 
                         Else
-                            MelriZaCommonModule.ItemControllers(j).SetVisible(True)
+                            MelriZaCommonModule.ItemControllers(j).Shown = True
                             MelriZaCommonModule.ItemControllers(j).SetActive(True)
 
                         End If
                     Else
-                        MelriZaCommonModule.ItemControllers(j).SetVisible(True)
+                        MelriZaCommonModule.ItemControllers(j).Shown = True
                     End If
                 End If
             End If
@@ -1307,14 +1307,14 @@ Module WorkspaceModule
                                     xBar.Visible = True
                                     xBar.RecalcLayout()
                                     xBar.Refresh()
-                                    MelriZaCommonModule.ItemControllers(j).SetVisible(True)
+                                    MelriZaCommonModule.ItemControllers(j).Shown = True
                                     MelriZaCommonModule.ItemControllers(j).SetActive(True)
                                 Else
-                                    MelriZaCommonModule.ItemControllers(j).SetVisible(True)
+                                    MelriZaCommonModule.ItemControllers(j).Shown = True
                                     MelriZaCommonModule.ItemControllers(j).SetActive(True)
                                 End If
                             Else
-                                MelriZaCommonModule.ItemControllers(j).SetVisible(True)
+                                MelriZaCommonModule.ItemControllers(j).Shown = True
                             End If
                         End If
                     End If

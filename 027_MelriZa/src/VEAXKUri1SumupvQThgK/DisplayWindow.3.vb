@@ -52,7 +52,7 @@ Partial Friend Class DisplayController
                 fnt = New Font(MelriZaCommonModule.FontDefaultNew.Name, MelriZaCommonModule.FontDefaultNew.Size)
                 ' The control is marked not updatable until it is fully configured. It becomes
                 ' updatable just before it enters the cache.
-                cCt.Fonte = fnt : cCt.posx = _dragStartX * AppContext.STDgriglayoutwidth : cCt.posy = _dragStartY * AppContext.STDgriglayouthight : cCt.CtrlAggiornabile = False
+                cCt.Fonte = fnt : cCt.posx = _dragStartX * AppContext.GridStep : cCt.posy = _dragStartY * AppContext.GridStep : cCt.CtrlAggiornabile = False
                 ' The undo state is pushed before the control is configured and the redo state
                 ' after it is built, so each new control forms one undo step.
                 PushUndoState(cCt)
@@ -106,7 +106,7 @@ Partial Friend Class DisplayController
                                 Case 5 : cCt.LedOrGaugeOrCustomControlSize = 300
                             End Select
                             cCt.CustomTitleForeColor = MelriZaCommonModule.PageWidth : cCt.CustomTitleBackColor = MelriZaCommonModule.PageHeight : cCt.CustomValueForecolor = MelriZaCommonModule.MarginLeft : cCt.CustomValueBackcolor = MelriZaCommonModule.MarginTop
-                            fnt = New Font(MelriZaCommonModule.FontDefaultNew.Name, MelriZaCommonModule.FontDefaultNew.Size) : cCt.Fonte = fnt : cCt.posx = _dragStartX * AppContext.STDgriglayoutwidth : cCt.posy = _dragStartY * AppContext.STDgriglayouthight : cCt.CtrlAggiornabile = False
+                            fnt = New Font(MelriZaCommonModule.FontDefaultNew.Name, MelriZaCommonModule.FontDefaultNew.Size) : cCt.Fonte = fnt : cCt.posx = _dragStartX * AppContext.GridStep : cCt.posy = _dragStartY * AppContext.GridStep : cCt.CtrlAggiornabile = False
                             cCt.CustomTitlePosition = 1 : cCt.CustomAuxiliaryTextPosition = 1
                             PushUndoState(cCt)
                             Dim cDevice As String = "", cEntity As String = "", cVariable As String = ""
@@ -187,7 +187,7 @@ Partial Friend Class DisplayController
                         For i As Integer = 0 To UBound(MelriZaCommonModule.ColumnDefinitions)
                             newid = CalibrationTools.NextControlId(FormIndex) : KeyInCollectio1 = CalibrationTools.BuildTimestampedId(FormIndex, newid)
                             Dim cCt As CtrlWinClass = New CtrlWinClass With {.AlignToDB = (MelriZaCommonModule.CacheAligBaseTo = 1), .MyKeyInCollection = KeyInCollectio1, .windowindex = FormIndex, .ID = newid, .OrdineScritturaPerLogStoreEChart = newid, .tipo = tipo, .CustomTitleForeColor = MelriZaCommonModule.FontForeColor, .CustomTitleBackColor = MelriZaCommonModule.FontBackColor, .CustomValueForecolor = MelriZaCommonModule.CellPadding, .CustomValueBackcolor = MelriZaCommonModule.CellSpacing}
-                            fnt = New Font(MelriZaCommonModule.FontDefaultNew.Name, MelriZaCommonModule.FontDefaultNew.Size) : cCt.Fonte = fnt : cCt.posx = _dragStartX * AppContext.STDgriglayoutwidth : cCt.posy = _dragStartY * AppContext.STDgriglayouthight : cCt.CtrlAggiornabile = False
+                            fnt = New Font(MelriZaCommonModule.FontDefaultNew.Name, MelriZaCommonModule.FontDefaultNew.Size) : cCt.Fonte = fnt : cCt.posx = _dragStartX * AppContext.GridStep : cCt.posy = _dragStartY * AppContext.GridStep : cCt.CtrlAggiornabile = False
                             cCt.CustomTitlePosition = 0 : cCt.CustomAuxiliaryTextPosition = 0
                             cCt.PotSliderID = 7 : cCt.PotSliderOrientation = 1
                             PushUndoState(cCt)
@@ -333,8 +333,8 @@ Partial Friend Class DisplayController
                                 cCt.ID = newid
                                 cCt.OrdineScritturaPerLogStoreEChart = newid
                                 cCt.tipo = tipo
-                                cCt.posx = _dragStartX * AppContext.STDgriglayoutwidth
-                                cCt.posy = _dragStartY * AppContext.STDgriglayouthight
+                                cCt.posx = _dragStartX * AppContext.GridStep
+                                cCt.posy = _dragStartY * AppContext.GridStep
                                 cCt.CtrlAggiornabile = False
                                 ' Here the calibration data is loaded before PushUndoState, so the
                                 ' undo snapshot already holds it.
@@ -402,8 +402,8 @@ Partial Friend Class DisplayController
                     Dim cCt As CtrlWinClass = New CtrlWinClass With {.MyKeyInCollection = KeyInCollection, .windowindex = FormIndex, .ID = newid, .OrdineScritturaPerLogStoreEChart = newid, .tipo = tipo, .CustomTitleForeColor = MelriZaCommonModule.FontForeColor, .CustomTitleBackColor = MelriZaCommonModule.FontBackColor, .CustomValueForecolor = MelriZaCommonModule.CellPadding, .CustomValueBackcolor = MelriZaCommonModule.CellSpacing}
                     Dim fnt1 As Font = New Font(MelriZaCommonModule.FontDefaultNew.Name, MelriZaCommonModule.FontDefaultNew.Size)
                     cCt.Fonte = fnt1
-                    cCt.posx = _dragStartX * AppContext.STDgriglayoutwidth
-                    cCt.posy = _dragStartY * AppContext.STDgriglayouthight
+                    cCt.posx = _dragStartX * AppContext.GridStep
+                    cCt.posy = _dragStartY * AppContext.GridStep
                     cCt.CtrlAggiornabile = False
 
                     If tipo = 11 Then  'title
