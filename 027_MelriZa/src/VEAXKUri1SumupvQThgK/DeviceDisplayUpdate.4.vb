@@ -71,7 +71,7 @@ Partial Friend Class DisplayController
                             numbytefiltrato = AppContext.AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(CtrlMsg, tmpELFOriented)
 
                             ' calcolo valore max variabile 
-                            dblValoreConv = KnobController.PowerOf(256, CShort(numbytefiltrato)) - 1
+                            dblValoreConv = KnobController.IntPower(256, CShort(numbytefiltrato)) - 1
 
                             If SpedisciPotAbilitato Then
 
@@ -155,7 +155,7 @@ Partial Friend Class DisplayController
                                         ' Reinterprets the raw value as two's complement. With
                                         ' CustomSize 2, ingressomax is 65536 and raw 65535 (at
                                         ' least 32768) becomes -1.
-                                        ingressomax = KnobController.PowerOf(256, CShort(CtrlMsg.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)))
+                                        ingressomax = KnobController.IntPower(256, CShort(CtrlMsg.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)))
                                         If (ValorePotenziometroIng_Scal1_BINARIO >= ingressomax / 2) Then
                                             ValorePotenziometroIng_Scal1_BINARIO = ValorePotenziometroIng_Scal1_BINARIO - ingressomax
                                         End If
@@ -396,7 +396,7 @@ Partial Friend Class DisplayController
                                                 Dim massimoigraph As Double = 0
 
                                                 If IsSigned(CtrlMsg.CustomConversionANDType) Then
-                                                    massimoigraph = KnobController.PowerOf(256, CShort(CtrlMsg.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)))
+                                                    massimoigraph = KnobController.IntPower(256, CShort(CtrlMsg.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)))
                                                     If (valore_grafico >= massimoigraph / 2) Then
                                                         valore_grafico = valore_grafico - massimoigraph
                                                     End If

@@ -131,29 +131,29 @@ Partial Friend Class DisplayController
             If counts.Length > 0 Then
                 Dim found As Integer = -1
                 For index As Integer = 0 To counts.Length - 1
-                    If counts(index).Label = fileName Then
+                    If counts(index).FileName = fileName Then
                         found = index
                         Exit For
                     End If
                 Next
                 If found = -1 Then
                     Dim entry As FileCount
-                    entry.Label = fileName : entry.Number = 1 : ReDim Preserve counts(counts.Length)
+                    entry.FileName = fileName : entry.Occurrences = 1 : ReDim Preserve counts(counts.Length)
                     counts(counts.Length - 1) = entry
                 Else
-                    counts(found).Number += 1
+                    counts(found).Occurrences += 1
                 End If
             Else
                 Dim entry As FileCount
-                entry.Label = fileName : entry.Number = 1 : ReDim Preserve counts(counts.Length)
+                entry.FileName = fileName : entry.Occurrences = 1 : ReDim Preserve counts(counts.Length)
                 counts(counts.Length - 1) = entry
             End If
         Next
         Dim lastIndex As Integer = counts.Length - 1
         For i As Integer = 0 To lastIndex
-            menu.DropDownItems.Add(counts(i).Label & " [" & CStr(counts(i).Number) & "]")
+            menu.DropDownItems.Add(counts(i).FileName & " [" & CStr(counts(i).Occurrences) & "]")
             ' The tag holds the bare label, without the count, for OnRecentItemClick.
-            menu.DropDownItems(menu.DropDownItems.Count - 1).Tag = counts(i).Label
+            menu.DropDownItems(menu.DropDownItems.Count - 1).Tag = counts(i).FileName
             AddHandler menu.DropDownItems(menu.DropDownItems.Count - 1).Click, AddressOf OnRecentItemClick
         Next
     End Sub

@@ -77,7 +77,7 @@ Namespace VEAXKUri1SumupvQThgK
                         'eventuale conversione per valori negativi
                         If (CalneZa.EvneZa.IsSigned(DatoPerIng.CustomConversionANDType) = True) Then
                             'valore negativo: sottraggo offset
-                            offsetNumero = App.KnobControl.KnobController.PowerOf(256, CShort(DatoPerIng.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)))
+                            offsetNumero = App.KnobControl.KnobController.IntPower(256, CShort(DatoPerIng.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)))
                             ' Signed types wrap like two's complement: values at or above half the
                             ' offset become negative. With an offset of 65536, a raw 65535 becomes
                             ' -1, 32768 becomes -32768 and 32767 stays positive.
@@ -172,7 +172,7 @@ Namespace VEAXKUri1SumupvQThgK
                         'eventuale conversione per valori negativi
                         If (CalneZa.EvneZa.IsSigned(DatoPerCtrl.CustomConversionANDType) = True) Then
                             'valore negativo: sottraggo offset
-                            offsetNumero = App.KnobControl.KnobController.PowerOf(256, CShort(DatoPerCtrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)))
+                            offsetNumero = App.KnobControl.KnobController.IntPower(256, CShort(DatoPerCtrl.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible)))
                             If numericValue >= offsetNumero / 2 Then
                                 numericValue = numericValue - offsetNumero
                             End If
