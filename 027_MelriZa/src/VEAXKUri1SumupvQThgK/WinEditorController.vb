@@ -492,11 +492,11 @@ Partial Friend Class DisplayController
             BuildControl(tempKey)
         Next
 
-        ContentPanel.GetSuperToolTip().Active = True
-        ContentPanel.GetSuperToolTip().ShowAlways = True
-        ContentPanel.GetSuperToolTip().AutoPopDelay = 5000
-        ContentPanel.GetSuperToolTip().InitialDelay = 100
-        ContentPanel.GetSuperToolTip().ReshowDelay = 500
+        ContentPanel.ToolTip1.Active = True
+        ContentPanel.ToolTip1.ShowAlways = True
+        ContentPanel.ToolTip1.AutoPopDelay = 5000
+        ContentPanel.ToolTip1.InitialDelay = 100
+        ContentPanel.ToolTip1.ReshowDelay = 500
         ' The label table is reset here too, so entries must be added after this setup.
         ReDim LineConfigs(0)
         FormTools.FormController.HideForm(False)
