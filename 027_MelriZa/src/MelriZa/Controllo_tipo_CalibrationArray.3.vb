@@ -110,16 +110,16 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 ' The chart type follows the first checked button in the order BUTTON11, BUTTON13,
                 ' BUTTON12. If none is checked, TwoDChartType is left as it was.
                 If DSCM_Module.isSel(ToolStripVettore.Items.Item("BUTTON11")) Then
-                    dd.TwoDChartType = TwoDChartTypeEnum.Linear
+                    dd.TwoDChartType = ChartType.PlotCurve
                 ElseIf DSCM_Module.isSel(ToolStripVettore.Items.Item("BUTTON13")) Then
-                    dd.TwoDChartType = TwoDChartTypeEnum.Bar
+                    dd.TwoDChartType = ChartType.PlotMultiAxis
                 ElseIf DSCM_Module.isSel(ToolStripVettore.Items.Item("BUTTON12")) Then
-                    dd.TwoDChartType = TwoDChartTypeEnum.PositionBar
+                    dd.TwoDChartType = ChartType.PlotIstogram
                 End If
             End If
         Else
             SplitGridE2D.Panel2Collapsed = True
-            dd.TwoDChartType = TwoDChartTypeEnum.None
+            dd.TwoDChartType = ChartType.NoPlot
         End If
         Refresh()
     End Sub
