@@ -15,6 +15,8 @@ Module AppContext
     Public DeviceCatalog As New EvmeLor()
     Public AlterDeviceMode As EvmeLor.AlterDeviceEnum
     Public Devices As List(Of ECTServerNode)
+    ''' <summary>The program's own settings (ELVENO Technology\ECT\MelriZa\MelriZa.MDBX in the user's data folder), as the other tools keep theirs.</summary>
+    Public GeneralSettings As New CalneZa.ECTGPSettings(Environment.SpecialFolder.ApplicationData, "MelriZa")
 
     ''' <summary>The menu texts and messages (lang\MelriZa.SDBX).</summary>
     Public LanguageData As New DataSet
@@ -23,6 +25,14 @@ Module AppContext
     Public Function LoadPhrase(ByVal form As String, ByVal ID As String, ByVal arg() As String) As String
         Return CalneZa.EvneZa.GetMenuItem(LanguageData, form, MelriZaCommonModule.OperatorName, ID, ID, arg)
     End Function
+
+    ''' <summary>A message in the main window's status bar (SBL_Message); ClearStatusText empties it.</summary>
+    Public Sub SetStatusText(ByVal text As String)
+        If MainForm IsNot Nothing Then MainForm.SBL_Message.Text = text
+    End Sub
+    Public Sub ClearStatusText()
+        SetStatusText("")
+    End Sub
 
     ''' <summary>The screen's scale against the pages' design (positions are stored divided by it).</summary>
     Public ScaleX As Double = 1

@@ -153,7 +153,7 @@ Namespace App.DeviceStatus
                         For Each Ctrl As CtrlWinClass In MelriZaCommonModule.ControlCache(i).Values
                             If Ctrl.CtrlAggiornabile Then
                                 Select Case Ctrl.tipo
-                                    Case UC_type._2INOUTIO, UC_type._2INOUTV0_V10, UC_type._3INOUTV0_V10, UC_type._4INOUT_PH_EC, UC_type._2INOUTI420, UC_type._4INOUTPH_V2, UC_type._BLTROB, UC_type._OPTRH, UC_type._OPTRHTLISC, UC_type._ROBTOUCH_CO2
+                                    Case MelriZa.enumDisplayObjectType.TIPO_MISURE, MelriZa.enumDisplayObjectType.TIPO_TESTO, MelriZa.enumDisplayObjectType.TIPO_LED_DI_STATO, MelriZa.enumDisplayObjectType.TIPO_GAUGE, MelriZa.enumDisplayObjectType.TIPO_CONTROLLO, MelriZa.enumDisplayObjectType.TIPO_INDIRIZZO_MEMORIA, MelriZa.enumDisplayObjectType.TIPO_MEMORY_DUMP, MelriZa.enumDisplayObjectType.TIPO_CALIBRATION_VALUE, MelriZa.enumDisplayObjectType.TIPO_CALIBRATION_CURVE, MelriZa.enumDisplayObjectType.TIPO_CALIBRATION_MAP
                                         Return True
                                 End Select
                             End If
@@ -164,6 +164,9 @@ Namespace App.DeviceStatus
 
             Return False
         End Function
+
+        ''' <summary>The requested sampling rates as the main window shows them, " (text rate rate ...)" or "".</summary>
+        Public RequestedSamplingRatesText As String = ""
 
         ''' <summary>
         ''' Collects one rate in samples per second for each distinct setting among the listed
@@ -179,7 +182,7 @@ Namespace App.DeviceStatus
                         For Each Ctrl As CtrlWinClass In MelriZaCommonModule.ControlCache(i).Values
                             If Ctrl.CtrlAggiornabile Then
                                 Select Case Ctrl.tipo
-                                    Case UC_type._2INOUTIO, UC_type._2INOUTV0_V10, UC_type._3INOUTV0_V10, UC_type._4INOUT_PH_EC, UC_type._2INOUTI420, UC_type._4INOUTPH_V2, UC_type._BLTROB, UC_type._OPTRH, UC_type._OPTRHTLISC, UC_type._ROBTOUCH_CO2
+                                    Case MelriZa.enumDisplayObjectType.TIPO_MISURE, MelriZa.enumDisplayObjectType.TIPO_TESTO, MelriZa.enumDisplayObjectType.TIPO_LED_DI_STATO, MelriZa.enumDisplayObjectType.TIPO_GAUGE, MelriZa.enumDisplayObjectType.TIPO_CONTROLLO, MelriZa.enumDisplayObjectType.TIPO_INDIRIZZO_MEMORIA, MelriZa.enumDisplayObjectType.TIPO_MEMORY_DUMP, MelriZa.enumDisplayObjectType.TIPO_CALIBRATION_VALUE, MelriZa.enumDisplayObjectType.TIPO_CALIBRATION_CURVE, MelriZa.enumDisplayObjectType.TIPO_CALIBRATION_MAP
                                         If Ctrl.SamplingType = CalneZa.ECTConst.SamplingTypes.AllEvents Then
                                             ' AllEvents adds no number, only the " oo" marker at
                                             ' the end. If every control uses AllEvents, the list
@@ -217,7 +220,7 @@ Namespace App.DeviceStatus
                 RequestedSamplingRatesText = ""
             Else
                 tmpSampling.Sort()
-                RequestedSamplingRatesText = " (" & GetTraduzione("frmMDI", "REQUESTEDSAMPLINGRATES", Nothing)
+                RequestedSamplingRatesText = " (" & AppContext.AppContext.LoadPhrase("frmMDI", "REQUESTEDSAMPLINGRATES", Nothing)
                 For Each Sampl As Double In tmpSampling
                     ' Each rate gets a trailing ";" separator.
                     RequestedSamplingRatesText = RequestedSamplingRatesText & " " & NUM_to_STRINGA_decimali_significativi(Sampl, 2, ".") & ";"
@@ -280,7 +283,7 @@ Namespace App.DeviceStatus
 
                     Select Case tmpStato
                         Case 1
-                            Dim tmpText As String = GetTraduzione(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " On"
+                            Dim tmpText As String = AppContext.AppContext.LoadPhrase(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " On"
 
                             ' Text and image are written only when the text differs, so an
                             ' unchanged state does not reassign the toolbar item. The image always
@@ -298,7 +301,7 @@ Namespace App.DeviceStatus
                             End If
 
                         Case 2
-                            Dim tmpText As String = GetTraduzione(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " Off"
+                            Dim tmpText As String = AppContext.AppContext.LoadPhrase(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " Off"
 
                             If AppContext.AppContext.MainForm.CheckLearn.Text <> tmpText Then
                                 AppContext.AppContext.MainForm.CheckLearn.Text = tmpText
@@ -319,7 +322,7 @@ Namespace App.DeviceStatus
                                 If NumStates = 1 Then
                                     Dim tmpText As String
 
-                                    tmpText = GetTraduzione(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " def.(On)"
+                                    tmpText = AppContext.AppContext.LoadPhrase(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " def.(On)"
 
                                     If AppContext.AppContext.MainForm.CheckLearn.Text <> tmpText Then
                                         AppContext.AppContext.MainForm.CheckLearn.Text = tmpText
@@ -335,7 +338,7 @@ Namespace App.DeviceStatus
                                 Else
                                     Dim tmpText As String
 
-                                    tmpText = GetTraduzione(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " def.(Off)"
+                                    tmpText = AppContext.AppContext.LoadPhrase(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " def.(Off)"
 
                                     If AppContext.AppContext.MainForm.CheckLearn.Text <> tmpText Then
                                         AppContext.AppContext.MainForm.CheckLearn.Text = tmpText
@@ -352,7 +355,7 @@ Namespace App.DeviceStatus
                             Else
                                 ' A transparent default cannot be resolved, so it is shown with
                                 ' question marks.
-                                Dim tmpText As String = GetTraduzione(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " def.(???)"
+                                Dim tmpText As String = AppContext.AppContext.LoadPhrase(FrmMDI.Name, "BUTTON_LEARN", Nothing) & " def.(???)"
 
                                 If AppContext.AppContext.MainForm.CheckLearn.Text <> tmpText Then
                                     AppContext.AppContext.MainForm.CheckLearn.Text = tmpText
@@ -412,7 +415,7 @@ Namespace App.DeviceStatus
                     Select Case StCode
                         ' Here 0 maps to On and 1 to Off, the reverse of the learn state codes.
                         Case 0
-                            Dim tmpText As String = GetTraduzione(FrmMDI.Name, "BUTTON_ENGINE", Nothing) & " On"
+                            Dim tmpText As String = AppContext.AppContext.LoadPhrase(FrmMDI.Name, "BUTTON_ENGINE", Nothing) & " On"
 
                             If AppContext.AppContext.MainForm.Engine.Text <> tmpText Then
                                 AppContext.AppContext.MainForm.Engine.Text = tmpText
@@ -427,7 +430,7 @@ Namespace App.DeviceStatus
                             End If
 
                         Case 1
-                            Dim tmpText As String = GetTraduzione(FrmMDI.Name, "BUTTON_ENGINE", Nothing) & " Off"
+                            Dim tmpText As String = AppContext.AppContext.LoadPhrase(FrmMDI.Name, "BUTTON_ENGINE", Nothing) & " Off"
 
                             If AppContext.AppContext.MainForm.Engine.Text <> tmpText Then
                                 AppContext.AppContext.MainForm.Engine.Text = tmpText
