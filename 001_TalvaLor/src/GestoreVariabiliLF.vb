@@ -22,7 +22,9 @@ Public Class GestoreVariabiliLF
     End Function
 End Class
 
-''' <summary>Type of a value read from the ECU (DtbELFVarType); ANONE when none is set.</summary>
+''' <summary>Type of a value read from the ECU (DtbELFVarType); ANONE when none is set, TypeFloat
+''' for a floating-point value (the code 3 the display and log converters test).</summary>
 Public Enum VarTypeByte As Byte
     ANONE = 0
+    TypeFloat = 3
 End Enum
