@@ -32,6 +32,12 @@ Public Module ECTBaseModule
         eFRC_DbTypeInt32 = 4
         eFRC_DbTypeDouble = 7
     End Enum
+
+    ''' <summary>The same field types under the names the display program's setting tables use.</summary>
+    Public Enum EFITypeCode As Integer
+        ETInteger = EFIDTBFieldType.eFRC_DbTypeInt32
+        ETdouble = EFIDTBFieldType.eFRC_DbTypeDouble
+    End Enum
 End Module
 
 ''' <summary>
