@@ -610,7 +610,7 @@ Module WorkspaceModule
 
         ' Every table and column below is checked before use, so a file written with fewer tables
         ' or columns still loads what it has.
-        If AppContext.AppContext.DeviceCatalog.MyReadXML_general(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.DeviceKind, ds, sNomeFile, SuccessfulRead, dataCRCIsWrong) Then
+        If AppContext.AppContext.DeviceCatalog.MyReadXML_general(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ds, sNomeFile, SuccessfulRead, dataCRCIsWrong) Then
             Try
                 'XML OK
                 'Procedo con le letture
@@ -906,7 +906,7 @@ Module WorkspaceModule
         '-------------------------
         Dim bSaved As Boolean
 
-        If AppContext.AppContext.DeviceCatalog.MyReadXML_general(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.DeviceKind, ds, sNomeFile, SuccessfulRead, dataCRCIsWrong) Then
+        If AppContext.AppContext.DeviceCatalog.MyReadXML_general(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ds, sNomeFile, SuccessfulRead, dataCRCIsWrong) Then
             'XML OK
             Try
                 'Procedo con le letture
@@ -921,11 +921,11 @@ Module WorkspaceModule
                                     ' in which pages have bars and layouts. It has to be set here,
                                     ' before the pages and windows below read it.
                                     bSaved = False
-                                    AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.DeviceKind, ClientUtilityModule.LastDeviceName, "DockedTabs", "Enabled", "1", bSaved, False)
+                                    AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientUtilityModule.LastDeviceName, "DockedTabs", "Enabled", "1", bSaved, False)
                                     MelriZaCommonModule.LastErrorCode = 1
                                 Else
                                     bSaved = False
-                                    AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.DeviceKind, ClientUtilityModule.LastDeviceName, "DockedTabs", "Enabled", "0", bSaved, False)
+                                    AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientUtilityModule.LastDeviceName, "DockedTabs", "Enabled", "0", bSaved, False)
                                     MelriZaCommonModule.LastErrorCode = 0
                                 End If
                             End If
