@@ -1394,7 +1394,7 @@ Module MainWindowModule
                     If MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).PageKey <> "" And _
                         MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).PageKey <> ActiveWindowProvider.GetActivePageKey() _
                         And MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).PageKey <> GetHiddenTabName() Then
-                        MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).SetVisibleInPage(False)
+                        MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).Shown = False
                     End If
                 End If
             Next
@@ -1414,15 +1414,15 @@ Module MainWindowModule
                                     bb.Visible = True
                                     bb.RecalcLayout()
                                     CType(bb, Control).Refresh()
-                                    MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).SetVisibleInPage(True)
+                                    MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).Shown = True
                                     MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).SetBarVisible(True)
                                 Else
-                                    MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).SetVisibleInPage(True)
+                                    MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).Shown = True
                                     MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).SetBarVisible(True)
                                 End If
                             End If
                         Else
-                            MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).SetVisibleInPage(True)
+                            MelriZaCommonModule.ItemControllers(bargood_cbnel_mntab).Shown = True
                         End If
                     End If
                 End If
