@@ -166,4 +166,15 @@ Public Class DalmeTraTests
         Assert.Equal(expected, Convert.FromBase64String(CStr(xml.Tables("CDFA").Rows(0)("Data"))))
         Assert.Equal(expected, File.ReadAllBytes("OUT.BIN"))
     End Sub
+
+    <Fact>
+    Public Sub SaveAsAnUnknownExtensionWritesNoFile()
+        UseCalibrationDevice()
+        File.WriteAllText("MAP.TAB", "   1   2   3   4   5   6   7   8" & vbCrLf & "   9  10  11  12  13  14  15  16" & vbCrLf)
+        Opened("MAP.TAB")
+        Dim cancelled As Boolean
+        App.Calibration.CalibrationGridHelper.SaveCalibrationTableToFile(0, Path.GetFullPath("OUT.XYZ"), False, cancelled)
+        Assert.False(File.Exists("OUT.XYZ"))
+        Assert.False(cancelled)
+    End Sub
 End Class
