@@ -21,46 +21,6 @@ Partial Public Class EvmeLor
         Return DevicesDataSet.Tables("Devices")
     End Function
 
-    Public Function Carica_SingoloSettaggio(ByVal MyRemotableInterface As IRemoteDeviceManagementInterface, ByVal AlterParameter As AlterDeviceEnum, ByVal username As String, ByVal Sezione As String, ByVal Elemento As String, Optional ByRef Trovato As Boolean = False) As String
-        Return Carica_Settaggi(MyRemotableInterface, AlterParameter, username, Sezione, Elemento, Trovato)
-    End Function
-
-    Public Function GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(ByVal IndiceDevice As Integer) As String
-        Return GetDevice_PathAndCompleteName(IndiceDevice)
-    End Function
-
-    Public Function GetDevice_FullPath_InBaseForm_WithoutELF_FromDeviceIndex(ByVal IndiceDevice As Integer) As String
-        Return GetDevice_BaseFormFullPath_FromIndex(IndiceDevice)
-    End Function
-
-    Public Function GetDevice_BaseName_FromDeviceIndex(ByVal IndiceDevice As Integer) As String
-        Return GetDevice_BaseNameFromDeviceDatabaseIndex(IndiceDevice)
-    End Function
-
-    Public Function GetDevice_FullDeviceFolderPath_FromDeviceDatabaseIndex(ByVal IndiceDevice As Integer) As String
-        Return GetDevice_Path_FromDeviceDatabaseIndex(IndiceDevice)
-    End Function
-
-    Public Function GetDevice_FullDeviceFolderPath_FromDeviceFolderPureName(ByVal DeviceName As String) As String
-        Return GetDevice_Path_FromStringa(DeviceName)
-    End Function
-
-    Public Function GetDevice_SPECIFICDEVICE_OR_MAINDEVICE_OR_DEFAULTFORM_FullPath_InFullForm_FromDeviceIDInAnyForm(ByVal unknown As String) As String
-        Return GetDevice_MainDevice_CompleteFormFullPath_FromUnknown(unknown)
-    End Function
-
-    Public Function GetDevice_Device_FullPath_InBaseForm_FromDeviceIDInAnyForm(ByVal unknown As String) As String
-        Return GetDevice_MainDevice_BaseFormFullPath_FromUnknown(unknown)
-    End Function
-
-    Public Function GetDevice_DeviceIndex_FromDeviceIDInAnyForm(ByVal unknown As String) As Integer
-        Return GetDevice_MainIndex(unknown)
-    End Function
-
-    Public Function GetDevice_BaseIndex_FromDeviceIDInAnyForm(ByVal unknown As String) As Integer
-        Return GetDevice_BaseIndex(unknown)
-    End Function
-
     Public Sub GetDevice_IsEncrypted(ByVal IndiceDevice As Integer, ByRef DeviceIsEncrypted As Boolean, ByRef DICP As Boolean)
         GetDeviceIsEncrypted(IndiceDevice, DeviceIsEncrypted, DICP)
     End Sub

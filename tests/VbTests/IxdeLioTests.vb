@@ -117,7 +117,7 @@ Public Class IxdeLioTests
         Dim vars As New IxdeLioSharedVariablesClass With {.SlaveMode = True, .ECTDevicesXMLClassObj = New EvmeLor,
             .MyRemotableDatabaseManagementInterfaceObj = New RemoteDeviceManagementTypeLib.RemoteDeviceManagementTypeLibClass()}
         vars.ECTDevicesXMLClassObj.LoadDeviceListDataTableFromFileAndAddMultiDevice(vars.MyRemotableDatabaseManagementInterfaceObj, Nothing, vars.MyAlterParameter, "test", False, False, False)
-        Dim index As Integer = vars.ECTDevicesXMLClassObj.GetDevice_DeviceIndex_FromDeviceIDInAnyForm("PUMP")
+        Dim index As Integer = vars.ECTDevicesXMLClassObj.GetDevice_MainIndex("PUMP")
         Dim elf As IxdeLio.ElfClass = Nothing
         Using pump As New ECTDevice(vars, False, index)
             Assert.True(pump.Loaded)

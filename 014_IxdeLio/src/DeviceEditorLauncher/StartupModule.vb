@@ -41,7 +41,7 @@ Module StartupModule
             If Light_ECTDN.CommandLineOptions.ValidateFileName.Length > 0 Then
                 DeviceManagement.DeviceFileOperations.ImportElfFile(ResCount)
             ElseIf Light_ECTDN.CommandLineOptions.AddDescriptorTarget.Length > 0 Then
-                Dim DeviceIndexBase As Integer = SharedVars.ECTDevicesXMLClassObj.GetDevice_DeviceIndex_FromDeviceIDInAnyForm(Light_ECTDN.CommandLineOptions.AddDescriptorTarget)
+                Dim DeviceIndexBase As Integer = SharedVars.ECTDevicesXMLClassObj.GetDevice_MainIndex(Light_ECTDN.CommandLineOptions.AddDescriptorTarget)
 
                 ' An ID that cannot be found here adds no failure.
                 If DeviceIndexBase >= 0 Then
@@ -58,7 +58,7 @@ Module StartupModule
                     ResCount += 1
                 End If
             ElseIf Light_ECTDN.CommandLineOptions.PasswordProtectFile.Length > 0 Then
-                Dim DeviceIndexBase As Integer = SharedVars.ECTDevicesXMLClassObj.GetDevice_DeviceIndex_FromDeviceIDInAnyForm(Light_ECTDN.CommandLineOptions.PasswordProtectFile)
+                Dim DeviceIndexBase As Integer = SharedVars.ECTDevicesXMLClassObj.GetDevice_MainIndex(Light_ECTDN.CommandLineOptions.PasswordProtectFile)
                 If DeviceIndexBase >= 0 Then DeviceManagement.DeviceFileOperations.SetDevicePassword(DeviceIndexBase, Light_ECTDN.CommandLineOptions.ProtectionPassword)
                 ' The result depends on OperationSucceeded even when the device was not found and
                 ' nothing was run.
@@ -68,7 +68,7 @@ Module StartupModule
                     ResCount += 1
                 End If
             ElseIf Light_ECTDN.CommandLineOptions.UnprotectFile.Length > 0 Then
-                Dim DeviceIndexBase As Integer = SharedVars.ECTDevicesXMLClassObj.GetDevice_DeviceIndex_FromDeviceIDInAnyForm(Light_ECTDN.CommandLineOptions.UnprotectFile)
+                Dim DeviceIndexBase As Integer = SharedVars.ECTDevicesXMLClassObj.GetDevice_MainIndex(Light_ECTDN.CommandLineOptions.UnprotectFile)
                 If DeviceIndexBase >= 0 Then DeviceManagement.DeviceFileOperations.ReadDeviceMacro(DeviceIndexBase)
                 If Light_ECTDN.CommandLineOptions.OperationSucceeded Then
                     ResCount += 0

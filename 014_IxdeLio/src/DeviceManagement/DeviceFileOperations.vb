@@ -58,8 +58,8 @@ Friend Module DeviceFileOperations
                 ' deviceName is ByRef and gets the typed name before it is checked. A later cancel
                 ' leaves the caller holding the last name tried.
                 deviceName = devnome
-                full_anyform_sourcedevice_path = SharedVars.ECTDevicesXMLClassObj.GetDevice_FullDeviceFolderPath_FromDeviceFolderPureName(devnome)
-                full_anyform_destinationDevice_path = SharedVars.ECTDevicesXMLClassObj.GetDevice_SPECIFICDEVICE_OR_MAINDEVICE_OR_DEFAULTFORM_FullPath_InFullForm_FromDeviceIDInAnyForm(devnome)
+                full_anyform_sourcedevice_path = SharedVars.ECTDevicesXMLClassObj.GetDevice_Path_FromStringa(devnome)
+                full_anyform_destinationDevice_path = SharedVars.ECTDevicesXMLClassObj.GetDevice_MainDevice_CompleteFormFullPath_FromUnknown(devnome)
                 If IO.Directory.Exists(full_anyform_sourcedevice_path) = False Then
                     ' Leaving the loop here is required. The loop test calls Directory.GetFiles on
                     ' this folder, which throws when the folder does not exist.
@@ -69,8 +69,8 @@ Friend Module DeviceFileOperations
         Else
             devnome = deviceName
             Try
-                full_anyform_sourcedevice_path = SharedVars.ECTDevicesXMLClassObj.GetDevice_FullDeviceFolderPath_FromDeviceFolderPureName(devnome)
-                full_anyform_destinationDevice_path = SharedVars.ECTDevicesXMLClassObj.GetDevice_SPECIFICDEVICE_OR_MAINDEVICE_OR_DEFAULTFORM_FullPath_InFullForm_FromDeviceIDInAnyForm(devnome)
+                full_anyform_sourcedevice_path = SharedVars.ECTDevicesXMLClassObj.GetDevice_Path_FromStringa(devnome)
+                full_anyform_destinationDevice_path = SharedVars.ECTDevicesXMLClassObj.GetDevice_MainDevice_CompleteFormFullPath_FromUnknown(devnome)
                 ' With a name supplied by the caller there is no prompt. An existing device
                 ' folder, or any error resolving the paths, returns False.
                 If (IO.Directory.Exists(full_anyform_sourcedevice_path)) Then
@@ -137,13 +137,13 @@ Friend Module DeviceFileOperations
         ' The device list is reloaded so the index lookup below can find the file just written.
         dt = SharedVars.ECTDevicesXMLClassObj.LoadDeviceListDataTableFromFileAndAddMultiDevice(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, SharedVars.MyAlterParameter, ApplicationState.GlobalState.GetDeviceListWindowName(), False, False, True)
         Dim device_index As Integer
-        device_index = SharedVars.ECTDevicesXMLClassObj.GetDevice_DeviceIndex_FromDeviceIDInAnyForm(full_anyform_destinationDevice_path)
+        device_index = SharedVars.ECTDevicesXMLClassObj.GetDevice_MainIndex(full_anyform_destinationDevice_path)
         If Not device_index < 0 Then
             Dim loadinbackground As Boolean = False
             Using currentDevice As New ECTDevice(SharedVars, loadinbackground, device_index)
                 If currentDevice.Loaded Then
                     Dim device_basename As String
-                    device_basename = SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseName_FromDeviceIndex(device_index)
+                    device_basename = SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseNameFromDeviceDatabaseIndex(device_index)
                     ' Validation runs only when the stored base name equals the requested name,
                     ' ignoring case.
                     If device_basename.ToUpper = deviceName.ToUpper Then
@@ -349,7 +349,7 @@ Friend Module DeviceFileOperations
             device.SimpleDeviceDatabaseSave(False, SharedVars.extern_TraslationsAreCollapsed)
             If CommandLineOptions.CheckFileFilePath <> "" Then
                 Dim fullpathofsource As String
-                fullpathofsource = SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(deviceIndex)
+                fullpathofsource = SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(deviceIndex)
                 If IO.File.Exists(fullpathofsource) Then
                     Try
                         ' The old copy is removed first because File.Copy here does not overwrite.
@@ -381,7 +381,7 @@ Friend Module DeviceFileOperations
         Dim return_with_integrity_error_restored As Boolean = False
         Dim oldmessage As String = ""
         ' The filled dataset is disposed unused, and only the effects of the read itself remain.
-        CommandLineOptions.OperationSucceeded = SharedVars.ECTDevicesXMLClassObj.MyRead_DEVICE_MACRO(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, SharedVars.MyAlterParameter, dataSet1, SharedVars.ECTDevicesXMLClassObj.CleanMultiDeviceSuffix(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(deviceIndex)), cancel_open, Interminate_changes_in_actual_calibration, return_with_integrity_error_restored, oldmessage, False, return_with_checksum_error, return_with_Tooling_error_healed, True, True)
+        CommandLineOptions.OperationSucceeded = SharedVars.ECTDevicesXMLClassObj.MyRead_DEVICE_MACRO(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, SharedVars.MyAlterParameter, dataSet1, SharedVars.ECTDevicesXMLClassObj.CleanMultiDeviceSuffix(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(deviceIndex)), cancel_open, Interminate_changes_in_actual_calibration, return_with_integrity_error_restored, oldmessage, False, return_with_checksum_error, return_with_Tooling_error_healed, True, True)
         dataSet1.Dispose()
     End Sub
 
@@ -392,12 +392,12 @@ Friend Module DeviceFileOperations
         If CommandLineOptions.ValidateSecondFileName <> "" And Path.GetExtension(CommandLineOptions.ValidateSecondFileName).ToUpper = ".ELF" Then
             cancel_open = True
             Dim myindex As Integer
-            myindex = SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseIndex_FromDeviceIDInAnyForm(CommandLineOptions.ValidateFileName)
+            myindex = SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseIndex(CommandLineOptions.ValidateFileName)
             If Not myindex < 0 Then
                 Dim DeviceBaseNaME As String
                 Dim DeviceBaseFullNAMEinBaseform As String
-                DeviceBaseNaME = SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseName_FromDeviceIndex(myindex)
-                DeviceBaseFullNAMEinBaseform = SharedVars.ECTDevicesXMLClassObj.GetDevice_Device_FullPath_InBaseForm_FromDeviceIDInAnyForm(DeviceBaseNaME)
+                DeviceBaseNaME = SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseNameFromDeviceDatabaseIndex(myindex)
+                DeviceBaseFullNAMEinBaseform = SharedVars.ECTDevicesXMLClassObj.GetDevice_MainDevice_BaseFormFullPath_FromUnknown(DeviceBaseNaME)
 
                 Dim mydirname As String = IO.Path.GetDirectoryName(DeviceBaseFullNAMEinBaseform)
 
@@ -427,7 +427,7 @@ Friend Module DeviceFileOperations
                     Catch ex As Exception
                     End Try
                     Dim multidevicemodel As Integer
-                    multidevicemodel = SharedVars.ECTDevicesXMLClassObj.GetDevice_DeviceIndex_FromDeviceIDInAnyForm(CommandLineOptions.ValidateFileName)
+                    multidevicemodel = SharedVars.ECTDevicesXMLClassObj.GetDevice_MainIndex(CommandLineOptions.ValidateFileName)
                     Dim DS As New DataSet
                     Dim vistobasedevice As Boolean
                     Dim modified As Boolean
@@ -458,7 +458,7 @@ Friend Module DeviceFileOperations
         End If
 
         Dim device_index As Integer
-        device_index = SharedVars.ECTDevicesXMLClassObj.GetDevice_DeviceIndex_FromDeviceIDInAnyForm(CommandLineOptions.ValidateFileName)
+        device_index = SharedVars.ECTDevicesXMLClassObj.GetDevice_MainIndex(CommandLineOptions.ValidateFileName)
         If Not device_index < 0 Then
             Dim loadinbackground As Boolean = False
             Using currentDevice As New ECTDevice(SharedVars, loadinbackground, device_index)
@@ -539,7 +539,7 @@ Friend Module DeviceFileOperations
         Dim ASAP2_ExportEven_on_Replace_DisplayIdentifier_With_ASAP3Name As Boolean
         Dim L As String
         Dim settingFound As Boolean = False
-        L = SharedVars.ECTDevicesXMLClassObj.Carica_SingoloSettaggio(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "ASAP2", "ReplaceDisplayIdentifierWithASAP3Name", settingFound)
+        L = SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "ASAP2", "ReplaceDisplayIdentifierWithASAP3Name", settingFound)
         ' A setting counts as enabled only when its trimmed value is exactly "1". A missing
         ' setting or any other value disables it.
         If L.Trim = "1" Then
@@ -549,7 +549,7 @@ Friend Module DeviceFileOperations
         End If
         Dim ASAP2_ExportEven_on_Replace_Name_With_ASAP3Name As Boolean
         settingFound = False
-        L = SharedVars.ECTDevicesXMLClassObj.Carica_SingoloSettaggio(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "ASAP2", "ReplaceNameWithASAP3Name", settingFound)
+        L = SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "ASAP2", "ReplaceNameWithASAP3Name", settingFound)
         If L.Trim = "1" Then
             ASAP2_ExportEven_on_Replace_Name_With_ASAP3Name = True
         Else
@@ -557,7 +557,7 @@ Friend Module DeviceFileOperations
         End If
         Dim ASAP2_ExportEven_on_Replace_related_channel_with_label_if_missing As Boolean
         settingFound = False
-        L = SharedVars.ECTDevicesXMLClassObj.Carica_SingoloSettaggio(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "ASAP2", "ReplaceRelatedChannelWithLabelIfMissing", settingFound)
+        L = SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "ASAP2", "ReplaceRelatedChannelWithLabelIfMissing", settingFound)
         If L.Trim = "1" Then
             ASAP2_ExportEven_on_Replace_related_channel_with_label_if_missing = True
         Else
@@ -573,7 +573,7 @@ Friend Module DeviceFileOperations
         Dim IncompatibleDuplicateSubgroupIDList As New List(Of IncompatibleDuplicateSubGroupIDClass)
 
         Dim Cumulativo_Device_Index As Integer
-        Cumulativo_Device_Index = SharedVars.ECTDevicesXMLClassObj.GetDevice_DeviceIndex_FromDeviceIDInAnyForm(CommandLineOptions.Asap2ExportDeviceFileName)
+        Cumulativo_Device_Index = SharedVars.ECTDevicesXMLClassObj.GetDevice_MainIndex(CommandLineOptions.Asap2ExportDeviceFileName)
         ' The index must be greater than 0. Index 0 is treated like a missing device and gives
         ' 1001.
         If Cumulativo_Device_Index >= 0 Then
@@ -624,7 +624,7 @@ Friend Module DeviceFileOperations
         Dim Interminate_changes_in_actual_calibration As Boolean = False
         Dim Return_with_integrity_error_restored As Boolean = False
         Dim oldmessage As String = ""
-        If SharedVars.ECTDevicesXMLClassObj.MyRead_DEVICE_MACRO(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, SharedVars.MyAlterParameter, rwDatasetvar, SharedVars.ECTDevicesXMLClassObj.CleanMultiDeviceSuffix(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(deviceIndex)), dum2, Interminate_changes_in_actual_calibration, Return_with_integrity_error_restored, oldmessage, Not SharedVars.SlaveMode, return_with_checksum_error, return_with_Tooling_error_healed, False, True) Then
+        If SharedVars.ECTDevicesXMLClassObj.MyRead_DEVICE_MACRO(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, SharedVars.MyAlterParameter, rwDatasetvar, SharedVars.ECTDevicesXMLClassObj.CleanMultiDeviceSuffix(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(deviceIndex)), dum2, Interminate_changes_in_actual_calibration, Return_with_integrity_error_restored, oldmessage, Not SharedVars.SlaveMode, return_with_checksum_error, return_with_Tooling_error_healed, False, True) Then
 
 
             Dim OpenedChanneld() As DataRow

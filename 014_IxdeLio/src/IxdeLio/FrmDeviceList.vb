@@ -62,7 +62,7 @@ Public Class FrmDeviceList
             Dim DeviceIsEncrypted As Boolean = False
             Dim DeviceIsSuperProtected As Boolean = False
             SharedVars.ECTDevicesXMLClassObj.GetDevice_IsEncrypted(IndiceDevice, DeviceIsEncrypted, DeviceIsSuperProtected)
-            Dim DevicePath As String = SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceDevice)
+            Dim DevicePath As String = SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(IndiceDevice)
             If File.Exists(DevicePath) Then
                 ' Recorded while the grid still holds the selection, before the window hides.
                 Call MemorizzaDeviceCorrenteInRegistro()
@@ -181,7 +181,7 @@ Public Class FrmDeviceList
         Dim ConverSebernonImpConv, IsEncryptedFile As Boolean
         Dim CartellaDevice, PercorsoDevice As String
 
-        DirectoryIniziale = SharedVars.ECTDevicesXMLClassObj.Carica_SingoloSettaggio(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "LoadNewDevice", "Directory", False)
+        DirectoryIniziale = SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "LoadNewDevice", "Directory", False)
         ' Strings.Right(".XML", 3) gives "XML" as the extension filter.
         If ApriFile(SharedVars.CurrentForm, FileNames, IxdeLioSharedFunctionsModule.Determina_titolo_filedialog(SharedVars, "OPEN_DEV_TITLE", "STANDARD_OPEN"), "", Strings.Right(".XML", 3), DirectoryIniziale, "", False) Then
             CalneZa.FileModule.dividi_nome_file(FileNames(0), FolderName, FileName, Extension)
@@ -223,7 +223,7 @@ Public Class FrmDeviceList
             If NomeCompleto = "" Then
                 Me.Enabled = True
             Else
-                CartellaDevice = SharedVars.ECTDevicesXMLClassObj.GetDevice_FullDeviceFolderPath_FromDeviceFolderPureName(NomeDevice)
+                CartellaDevice = SharedVars.ECTDevicesXMLClassObj.GetDevice_Path_FromStringa(NomeDevice)
                 PercorsoDevice = CartellaDevice & "\" & NomeCompleto & ".XML"
                 If File.Exists(PercorsoDevice) Then
                     Dim Risposta As MsgBoxResult = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 16, {PercorsoDevice})
@@ -326,7 +326,7 @@ Public Class FrmDeviceList
             If SvMyBarFormObj.EscapeInProgressBar Or ExitProgressBar Then
                 Exit For
             End If
-            MyxRet = SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(i)
+            MyxRet = SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(i)
             SvMyBarFormObj.SetMessage(Path.GetFileNameWithoutExtension(MyxRet))
             SvMyBarFormObj.UpdateNumber(i + 1, -1)
             Dim bErrorFounded As Boolean = False
@@ -525,9 +525,9 @@ Public Class FrmDeviceList
         End If
 
         Dim activeDeviceName As String
-        activeDeviceName = SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseName_FromDeviceIndex(ActiveDeviceIndex)
-        FolderPath = SharedVars.ECTDevicesXMLClassObj.GetDevice_FullDeviceFolderPath_FromDeviceDatabaseIndex(ActiveDeviceIndex)
-        FullPath = SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(ActiveDeviceIndex)
+        activeDeviceName = SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseNameFromDeviceDatabaseIndex(ActiveDeviceIndex)
+        FolderPath = SharedVars.ECTDevicesXMLClassObj.GetDevice_Path_FromDeviceDatabaseIndex(ActiveDeviceIndex)
+        FullPath = SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(ActiveDeviceIndex)
         DeviceElfName = SharedVars.ECTDevicesXMLClassObj.GetDevice_ElfEstNameDevice(ActiveDeviceIndex)
 
         Dim newchild As Integer
@@ -540,7 +540,7 @@ NEWINPUTBOX:
             Exit Sub
         End If
 
-        NOME_NUOVO_CON_PATH = SharedVars.ECTDevicesXMLClassObj.GetDevice_FullDeviceFolderPath_FromDeviceFolderPureName(NuovoNome)
+        NOME_NUOVO_CON_PATH = SharedVars.ECTDevicesXMLClassObj.GetDevice_Path_FromStringa(NuovoNome)
         ' Example: new name "XYZ" and ELF name "MAIN" give "<folder of XYZ>\XYZ.MAIN.XML". With no
         ' ELF name the result is "\XYZ.XML".
         FullNUOVOPATH = NOME_NUOVO_CON_PATH + "\" + NuovoNome
@@ -558,7 +558,7 @@ NEWINPUTBOX:
 
         '##################################
         '#########	DUPLICA	##############
-        newchild = SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseIndex_FromDeviceIDInAnyForm(NuovoNome)       'trovo il nuovo child
+        newchild = SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseIndex(NuovoNome)       'trovo il nuovo child
 
         ' A base already exists under the new name. Duplication goes ahead only when both that
         ' base and the source have a ChildrenCount of 0, or both have a value other than 0 (-1
@@ -598,7 +598,7 @@ NEWINPUTBOX:
             Dim IsEncryptedFile As Boolean = False
             Dim extern_Crc16_Str As String = ""
             ' The source is read from its path with the multi-device suffix removed.
-            If SharedVars.ECTDevicesXMLClassObj.MyRead_DEVICE_MACRO(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, SharedVars.MyAlterParameter, NewDeviceDataSet, SharedVars.ECTDevicesXMLClassObj.CleanMultiDeviceSuffix(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(ActiveDeviceIndex)), ReloadedDevice, ConverSebernonImpConv, IsEncryptedFile, extern_Crc16_Str, False, DeviceIsEncrypted, DeviceIsSuperProtected, False, True) Then
+            If SharedVars.ECTDevicesXMLClassObj.MyRead_DEVICE_MACRO(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, SharedVars.MyAlterParameter, NewDeviceDataSet, SharedVars.ECTDevicesXMLClassObj.CleanMultiDeviceSuffix(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(ActiveDeviceIndex)), ReloadedDevice, ConverSebernonImpConv, IsEncryptedFile, extern_Crc16_Str, False, DeviceIsEncrypted, DeviceIsSuperProtected, False, True) Then
                 ' Renaming the dataset makes the written file carry the new base name. The import
                 ' path also reads DataSetName as the base name.
                 NewDeviceDataSet.DataSetName = NuovoNome
@@ -651,10 +651,10 @@ NEWINPUTBOX:
             Exit Sub
         End If
         'trovo la deviceID
-        Dim myid As String = SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseName_FromDeviceIndex(IndiceScelto)
+        Dim myid As String = SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseNameFromDeviceDatabaseIndex(IndiceScelto)
         Dim descrittore As String = SharedVars.ECTDevicesXMLClassObj.GetDevice_Description(IndiceScelto)
 
-        FolderPath = SharedVars.ECTDevicesXMLClassObj.GetDevice_FullDeviceFolderPath_FromDeviceDatabaseIndex(IndiceScelto)
+        FolderPath = SharedVars.ECTDevicesXMLClassObj.GetDevice_Path_FromDeviceDatabaseIndex(IndiceScelto)
         Dim IsMain As Boolean = SharedVars.ECTDevicesXMLClassObj.GetDevice_IsMain(IndiceScelto)
         ' With the folder missing, only a message is shown and nothing is deleted.
         If Not System.IO.Directory.Exists(FolderPath) Then
@@ -669,29 +669,29 @@ NEWINPUTBOX:
         ' The XML goes first. The side files use the same full path with ".XML" replaced, e.g.
         ' ...\ABC\ABC.MAIN.XML becomes ...\ABC\ABC.MAIN.DDB. The paths come from the in-memory
         ' Devices table, so they can still be built after the file is gone.
-        File.Delete(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto))
+        File.Delete(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(IndiceScelto))
 
         '################# Cancello tutte e 4 le possibili estensioni del device *.ddb, *.ebk, *.ebk2, *.mdb ##########################
 
         Dim bMyresult As Boolean
-        bMyresult = File.Exists(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto), ".DDB"))
+        bMyresult = File.Exists(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(IndiceScelto), ".DDB"))
         If bMyresult Then
-            File.Delete(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto), ".DDB"))
+            File.Delete(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(IndiceScelto), ".DDB"))
         End If
 
-        bMyresult = File.Exists(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto), ".EBK"))
+        bMyresult = File.Exists(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(IndiceScelto), ".EBK"))
         If bMyresult Then
-            File.Delete(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto), ".EBK"))
+            File.Delete(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(IndiceScelto), ".EBK"))
         End If
 
-        bMyresult = File.Exists(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto), ".EBK2"))
+        bMyresult = File.Exists(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(IndiceScelto), ".EBK2"))
         If bMyresult Then
-            File.Delete(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto), ".EBK2"))
+            File.Delete(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(IndiceScelto), ".EBK2"))
         End If
 
-        bMyresult = File.Exists(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto), ".MDB"))
+        bMyresult = File.Exists(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(IndiceScelto), ".MDB"))
         If bMyresult Then
-            File.Delete(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto), ".MDB"))
+            File.Delete(Path.ChangeExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(IndiceScelto), ".MDB"))
         End If
 
         'controllo se si tratta di device padre...
@@ -714,17 +714,17 @@ NEWINPUTBOX:
                     ' is offered. With more than 1, the base file goes only when its ELFName
                     ' matches the selected device's, ignoring case.
                     If CInt(SharedVars.ECTDevicesXMLClassObj.deviceListDataSet.Tables("Devices").Rows(jjjj).Item("ChildrenCount")) = 1 Then
-                        If File.Exists(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InBaseForm_WithoutELF_FromDeviceIndex(jjjj)) Then File.Delete(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InBaseForm_WithoutELF_FromDeviceIndex(jjjj))
+                        If File.Exists(SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseFormFullPath_FromIndex(jjjj)) Then File.Delete(SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseFormFullPath_FromIndex(jjjj))
 
                         'cancello la directory
                         Dim mykeys(0) As String
-                        mykeys(0) = Path.GetDirectoryName(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto))
+                        mykeys(0) = Path.GetDirectoryName(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(IndiceScelto))
                         ' Folder removal is recursive and defaults to No. Errors are only printed
                         ' to the debug output.
                         Select Case Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 17, mykeys)
                             Case MsgBoxResult.Yes
                                 Try
-                                    Directory.Delete(Path.GetDirectoryName(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto)), True)
+                                    Directory.Delete(Path.GetDirectoryName(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(IndiceScelto)), True)
                                 Catch ex As Exception
                                     SuperDebugPrint(ex.Message)
                                 End Try
@@ -734,7 +734,7 @@ NEWINPUTBOX:
                     ElseIf CInt(SharedVars.ECTDevicesXMLClassObj.deviceListDataSet.Tables("Devices").Rows(jjjj).Item("ChildrenCount")) > 1 Then
 
                         If UCase(CStr(SharedVars.ECTDevicesXMLClassObj.deviceListDataSet.Tables("Devices").Rows(jjjj).Item("ELFName"))) = UCase(CStr(SharedVars.ECTDevicesXMLClassObj.deviceListDataSet.Tables("Devices").Rows(IndiceScelto).Item("ELFName"))) Then
-                            File.Delete(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InBaseForm_WithoutELF_FromDeviceIndex(jjjj))
+                            File.Delete(SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseFormFullPath_FromIndex(jjjj))
                         End If
 
                     End If
@@ -746,11 +746,11 @@ NEWINPUTBOX:
         Else
             ' A device that is not a base is offered folder removal directly.
             Dim mykeys(0) As String
-            mykeys(0) = Path.GetDirectoryName(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto))
+            mykeys(0) = Path.GetDirectoryName(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(IndiceScelto))
             Select Case Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 17, mykeys)
                 Case MsgBoxResult.Yes
                     Try
-                        Directory.Delete(Path.GetDirectoryName(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceScelto)), True)
+                        Directory.Delete(Path.GetDirectoryName(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(IndiceScelto)), True)
                     Catch ex As Exception
                         SuperDebugPrint(ex.Message)
                     End Try
@@ -1013,7 +1013,7 @@ NEWINPUTBOX:
             Dim extern_Crc16_Str As String = ""
             Dim DeviceIsEncrypted As Boolean = False
             Dim DeviceIsSuperProtected As Boolean = False
-            SharedVars.ECTDevicesXMLClassObj.MyRead_DEVICE_MACRO(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, SharedVars.MyAlterParameter, DeviceDataSet, SharedVars.ECTDevicesXMLClassObj.CleanMultiDeviceSuffix(SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceDevice)), ReloadedDevice, ConverSebernonImpConv, IsEncryptedFile, extern_Crc16_Str, False, DeviceIsEncrypted, DeviceIsSuperProtected, True, True)
+            SharedVars.ECTDevicesXMLClassObj.MyRead_DEVICE_MACRO(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, SharedVars.MyAlterParameter, DeviceDataSet, SharedVars.ECTDevicesXMLClassObj.CleanMultiDeviceSuffix(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(IndiceDevice)), ReloadedDevice, ConverSebernonImpConv, IsEncryptedFile, extern_Crc16_Str, False, DeviceIsEncrypted, DeviceIsSuperProtected, True, True)
             DeviceDataSet.Dispose()
             DeviceFileOperations.RefreshDeviceList(False, False, True)
             SharedVars.ECTDevicesXMLClassObj.IndividuaNelDatabaseIndiceDiRigaDiUltimoDeviceUtilizzato(ListaDeviceSuperGrid)
@@ -1138,7 +1138,7 @@ NEWINPUTBOX:
                         Dim DeviceIsEncrypted As Boolean = False
                         Dim DeviceIsSuperProtected As Boolean = False
                         SharedVars.ECTDevicesXMLClassObj.GetDevice_IsEncrypted(IndiceDevice, DeviceIsEncrypted, DeviceIsSuperProtected)
-                        Dim DevicePath As String = SharedVars.ECTDevicesXMLClassObj.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(IndiceDevice)
+                        Dim DevicePath As String = SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(IndiceDevice)
                         If File.Exists(DevicePath) Then
                             If Not DeviceIsEncrypted Then
                                 Me.Visible = False

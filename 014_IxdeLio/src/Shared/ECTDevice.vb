@@ -23,7 +23,7 @@ Namespace DorroLio
             Me.DeviceIndex = deviceIndex
             Dim list As EvmeLor = sharedVars.ECTDevicesXMLClassObj
             If deviceIndex < 0 OrElse deviceIndex >= list.deviceListDataSet.Tables("Devices").Rows.Count Then Return
-            DeviceFileName = list.CleanMultiDeviceSuffix(list.GetDevice_FullPath_InFullForm_WihELF_FromDeviceIndex(deviceIndex))
+            DeviceFileName = list.CleanMultiDeviceSuffix(list.GetDevice_PathAndCompleteName(deviceIndex))
             Dim isLocked, checksumExists, checksumResult, encrypted, protectedWithPassword As Boolean
             Dim message As String = ""
             DeviceDataSet = New DataSet
