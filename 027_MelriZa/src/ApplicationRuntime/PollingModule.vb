@@ -1717,7 +1717,7 @@ Namespace ApplicationRuntime
         ''' is duplicated (message 97) or when knobs are active but not connected.
         ''' </summary>
         Public Sub RunPeriodicScan()
-            If AppContext.AppContext.IsScanBlocked() Then Exit Sub
+            If AppContext.AppContext.IsCommandBlocked() Then Exit Sub
             Dim wasPolling As Boolean = AppContext.AppContext.PollingEnabled
             AppContext.AppContext.PollingEnabled = False
             WaitForPendingWorker()

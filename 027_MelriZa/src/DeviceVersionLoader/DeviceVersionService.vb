@@ -10,7 +10,7 @@ Namespace DeviceVersionLoader
             Dim variableSize As Integer
             Dim enableError As Boolean, statusError As Boolean
             ' Returns before polling is touched, so there is nothing to restore.
-            If AppContext.AppContext.IsShuttingDown() Then Return
+            If AppContext.AppContext.IsCommandBlocked() Then Return
             Dim ctrlWin As New TalvaLor.CtrlWinClass
             Dim versionCount As ULong
             Dim savedPollingEnabled As Boolean = AppContext.AppContext.PollingEnabled
@@ -57,7 +57,7 @@ Namespace DeviceVersionLoader
                     Else
                         ' Also shown when ReadStaticTableAddress found no device name or source
                         ' device, since both cases set enableError.
-                        AppContext.AppContext.Devices(0).ECTCommObj.MessaggioProblemaComunicazione(App.DeviceStatus.CalibrationTools.CalibrationDescriptor, AppContext.AppContext.MenuDatabase, CInt(MelriZaCommonModule.ThresholdLevel), CalneZa.EvneZa.VoceDiDatabaseMenu(AppContext.AppContext.MenuDatabase, "CommunicationErrorMessages", "DETAILED_ERROR_Learn", MelriZaCommonModule.OperatorName, Nothing), False)
+                        AppContext.AppContext.Devices(0).ECTCommObj.MessaggioProblemaComunicazione(App.DeviceStatus.CalibrationTools.CalibrationDescriptor, AppContext.AppContext.CommonMenu, CInt(MelriZaCommonModule.ThresholdLevel), CalneZa.EvneZa.VoceDiDatabaseMenu(AppContext.AppContext.CommonMenu, "CommunicationErrorMessages", "DETAILED_ERROR_Learn", MelriZaCommonModule.OperatorName, Nothing), False)
                     End If
                 End If
             End If

@@ -879,7 +879,7 @@ Module WorkspaceModule
         ImportWorkspaceCore()
         AppContext.AppContext.IsHandled = bGestito
         MainWindowModule.IsUpdating = OnCreazioneAutomatica
-        AppContext.AppContext.RefreshTimer.Start()
+        MainWindow.MainWindowModule.UpdateTimer.Start()
 
     End Sub
     ''' <summary>

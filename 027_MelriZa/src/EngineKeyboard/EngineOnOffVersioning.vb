@@ -12,8 +12,8 @@ Module EngineOnOffVersioning
         Dim mVersion As String = ""
         Dim myKDataSet As DataSet = New DataSet
         Dim m3SharedClass As DorroLio.EvmeLor = AppContext.AppContext.DeviceCatalog
-        Dim mForm As System.Windows.Forms.Form = AppContext.AppContext.MDIParentForm()
-        Dim RemDevInterf As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface = AppContext.AppContext.RemoteDeviceManagementXMLInterface()
+        Dim mForm As System.Windows.Forms.Form = AppContext.AppContext.MainForm
+        Dim RemDevInterf As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface = AppContext.AppContext.RemoteDeviceManager
         Dim mVersionType As DorroLio.EvmeLor.AlterDeviceEnum = AppContext.AppContext.AlterDeviceMode
         Dim mDeviceFullName As String = CalibrationTools.CalibrationSourceGuid
         Dim version As Integer = 0
@@ -152,7 +152,7 @@ Module EngineOnOffVersioning
         If ActualVersion >= 0 Then
 
             ' Devices whose configuration has no TabEngineOnOff table are left untouched.
-            If AppContext.AppContext.DeviceCatalog.EdbEsisteTabellaFileXML(AppContext.AppContext.RemoteDeviceManagementXMLInterface, CalibrationTools.CalibrationSourceGuid, "TabEngineOnOff") = True Then
+            If AppContext.AppContext.DeviceCatalog.EdbEsisteTabellaFileXML(AppContext.AppContext.RemoteDeviceManager, CalibrationTools.CalibrationSourceGuid, "TabEngineOnOff") = True Then
 
                 Attiva = ReadEngineStatus(ReadError)
 
@@ -160,8 +160,8 @@ Module EngineOnOffVersioning
 
                     Dim myKDataSet As New DataSet
                     Dim m3SharedClass As DorroLio.EvmeLor = AppContext.AppContext.DeviceCatalog
-                    Dim mForm As System.Windows.Forms.Form = AppContext.AppContext.MDIParentForm()
-                    Dim RemDevInterf As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface = AppContext.AppContext.RemoteDeviceManagementXMLInterface()
+                    Dim mForm As System.Windows.Forms.Form = AppContext.AppContext.MainForm
+                    Dim RemDevInterf As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface = AppContext.AppContext.RemoteDeviceManager
                     Dim mVersionType As DorroLio.EvmeLor.AlterDeviceEnum = AppContext.AppContext.AlterDeviceMode
                     Dim mDeviceFullName As String = CalibrationTools.CalibrationSourceGuid
                     Dim version As Integer = 0
@@ -258,7 +258,7 @@ Module EngineOnOffVersioning
                 Else
 
                     ' mDbMisBasePuro is still empty on this path.
-                    AppContext.AppContext.Devices(0).ECTCommObj.MessaggioProblemaComunicazione(mDbMisBasePuro, AppContext.AppContext.ErrorsToDisplay, MelriZaCommonModule.ThresholdLevel, CalneZa.EvneZa.VoceDiDatabaseMenu(AppContext.AppContext.ErrorsToDisplay, "CommunicationErrorMessages", "DETAILED_ERROR_EngineOnOff", MelriZaCommonModule.OperatorName, Nothing), False)
+                    AppContext.AppContext.Devices(0).ECTCommObj.MessaggioProblemaComunicazione(mDbMisBasePuro, AppContext.AppContext.CommonMenu, MelriZaCommonModule.ThresholdLevel, CalneZa.EvneZa.VoceDiDatabaseMenu(AppContext.AppContext.CommonMenu, "CommunicationErrorMessages", "DETAILED_ERROR_EngineOnOff", MelriZaCommonModule.OperatorName, Nothing), False)
 
                 End If
 

@@ -284,7 +284,7 @@ Module MainWindowModule
                                     MelriZaCommonModule.FormStates(formIndex).Base.DescriptorCategory = ActiveWindowProvider.CalibrationReloadRequest.Category Then
                                     MelriZaCommonModule.FormStates(formIndex).Base.DeviceParametersOk = False
                                     MelriZaCommonModule.FormStates(formIndex).Base.Parola_Ok = False
-                                    PollingModule.LoadDeviceParameters(formIndex, AppContext.AppContext.GetDeviceParameterFile(formIndex))
+                                    PollingModule.LoadDeviceParameters(formIndex, AppContext.AppContext.GetDeviceName(formIndex))
                                     For Each arrCtrl As CtrlWinClass In MelriZaCommonModule.ControlCache(formIndex).Values
                                         Select Case arrCtrl.tipo
                                             Case 104, 105
@@ -362,13 +362,13 @@ Module MainWindowModule
         If MelriZaCommonModule.IsSelectedAll = True Then
             MelriZaCommonModule.IsSelectedAll = False
 
-            AppContext.AppContext.RefreshServerState()
+            AppContext.AppContext.RefreshConnectionState()
 
-            AppContext.AppContext.SuspendReadProcessor()
+            AppContext.AppContext.RestartReadProcessor()
         End If
         If MelriZaCommonModule.IsLocked2 = True Then
             MelriZaCommonModule.IsLocked2 = False
-            AppContext.AppContext.RefreshServerState()
+            AppContext.AppContext.RefreshConnectionState()
 
             AppContext.AppContext.RestartReadProcessor()
         End If
@@ -376,12 +376,12 @@ Module MainWindowModule
         If MelriZaCommonModule.IsHidden = True Then
             MelriZaCommonModule.IsHidden = False
 
-            AppContext.AppContext.RefreshServerState()
+            AppContext.AppContext.RefreshConnectionState()
         End If
         If MelriZaCommonModule.IsTimerRunning = True Then
             MelriZaCommonModule.IsTimerRunning = False
-            AppContext.AppContext.RefreshServerState()
-            AppContext.AppContext.ResumeReadProcessor()
+            AppContext.AppContext.RefreshConnectionState()
+            AppContext.AppContext.RestartReadProcessor()
         End If
         ' LeftBound holds the pending connection request: 1 connects, 10 connects with retries
         ' while the main form is disabled, and 2 disconnects. It is set by RequestPotAction and
@@ -457,7 +457,7 @@ Module MainWindowModule
                     PollingModule.OnPollTick(True)
                     PollingModule.ForceRefresh = False
                     MelriZaCommonModule.IsGridVisible = False
-                    AppContext.AppContext.SetCommunicationState(4)
+                    AppContext.AppContext.SetCommState(4)
                     AppContext.AppContext.ClearDeviceData()
                     CalibrationTools.ApplyLogoAndRefresh(True)
                     PollingModule.ClearAllWindowLayouts()
@@ -970,7 +970,7 @@ Module MainWindowModule
 
 
         AppContext.AppContext.GridFilterService.Dispose()
-        AppContext.AppContext.DeviceRegistry.Dispose()
+        AppContext.AppContext.DescriptorService.Dispose()
         AppContext.AppContext.DeviceCatalog.Dispose()
 
         ' Remoting is ended before its host is disposed.
@@ -1274,7 +1274,7 @@ Module MainWindowModule
 
                 MainTabStrip.Tabs.Add(tab1)
 
-                Call AppContext.AppContext.RegisterTabPage(tab1.Name)
+                Call AppContext.AppContext.AddPageContainer(tab1.Name)
 
                 ' Close buttons are shown only with two or more visible tabs. One user tab plus
                 ' the hidden tab counts as 1, so no close buttons are shown.
@@ -1321,7 +1321,7 @@ Module MainWindowModule
             AddHandler tabAll.DoubleClick, AddressOf OnTabDoubleClick
             MainTabStrip.Tabs.Add(tabAll)
 
-            Call AppContext.AppContext.RegisterTabPage(tabAll.Name)
+            Call AppContext.AppContext.AddPageContainer(tabAll.Name)
 
             MainTabStrip.CloseButtonOnTabsVisible = False
         End If

@@ -218,7 +218,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 Me, _
                 mObjectDescriptor, _
                 AppContext.AppContext.LanguageData, _
-                AppContext.AppContext.UserControlDialogKey, _
+                AppContext.AppContext.CommonMenu, _
                 MelriZaCommonModule.OperatorName, _
                 MelriZaCommonModule.ThresholdLevel, _
                 mArrayContent, _
@@ -237,7 +237,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             )
 
             If AppContext.AppContext.GridFilterService.Grid_key_filter( _
-                AppContext.AppContext.Codici, _
+                AppContext.AppContext.MainForm, _
                 IsDirty, _
                 7, _
                 local_i, local_j, _

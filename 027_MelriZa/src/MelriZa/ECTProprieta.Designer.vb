@@ -181,7 +181,7 @@ Namespace MenuHelpers
       Dim OutMenuItem_str As String = ""
       Dim menuDefinition_str As String = ""
       menuDefinition_str = "L" & Trim(Str(MelriZaCommonModule.ThresholdLevel))
-      OutMenuItem_str = CalneZa.EvneZa.GetMenuItem(AppContext.AppContext.wizard_MenuxmlFILE, wizard_MenuDefinition_str, menuDefinition_str, parametri_str, "", Nothing, False)
+      OutMenuItem_str = CalneZa.EvneZa.GetMenuItem(AppContext.AppContext.LanguageData, wizard_MenuDefinition_str, menuDefinition_str, parametri_str, "", Nothing, False)
       Return OutMenuItem_str
     End Function
 

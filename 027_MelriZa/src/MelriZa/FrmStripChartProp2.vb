@@ -44,7 +44,7 @@ Public Class FrmStripChartProp2
         CanLoad = False
 
         ' Carica le lingue
-        Call CalneZa.EvneZa.Carico_lingua_form(AppContext.LinguaInEsecuzione, MelriZaCommonModule.OperatorName, Me, Me.Name, False)
+        Call CalneZa.EvneZa.Carico_lingua_form(AppContext.LanguageData, MelriZaCommonModule.OperatorName, Me, Me.Name, False)
 
         AddMeasure.Text = AppContext.LoadPhrase("frmWinEditor", "WINEDITOR_POPUP_MEASURE", Nothing)
         AddMemoryAddress.Text = AppContext.LoadPhrase("frmWinEditor", "WINEDITOR_POPUP_MEMORYADDRESS", Nothing)

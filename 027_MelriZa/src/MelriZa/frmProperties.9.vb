@@ -166,8 +166,8 @@ Partial Public Class frmProperties
 
         ' The row headers show the structural bounds in parentheses next to their labels, while
         ' the cells show the custom limits.
-        _potGrid.Rows(3).HeaderCell.Value = Trim(AppContext.M_GetString("frmProp", "TEXT36", Nothing)) & " (" & qmino & ")"
-        _potGrid.Rows(5).HeaderCell.Value = Trim(AppContext.M_GetString("frmProp", "TEXT37", Nothing)) & " (" & qmaxo & ")"
+        _potGrid.Rows(3).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TEXT36", Nothing)) & " (" & qmino & ")"
+        _potGrid.Rows(5).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TEXT37", Nothing)) & " (" & qmaxo & ")"
         Dim lmin, lmax As Double
         lmin = (Locale.CustomScaling.Bintoing_X(Locale.PotLimMinCustom_NOT_scaled, MinBit_number, IsSigned(Locale.CustomConversionANDType)))
         lmax = Locale.CustomScaling.Bintoing_X(Locale.PotLimMaxCustom_NOT_scaled, MinBit_number, IsSigned(Locale.CustomConversionANDType))

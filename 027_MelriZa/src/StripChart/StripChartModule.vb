@@ -1284,7 +1284,7 @@ Namespace StripChart
                             Case Else
                                 If showMessages = True Then
                                     Dim messageArgs As String() = {}
-                                    Dim ris As MsgBoxResult = DialogService.MessageBoxHelper.ds6rLSUjkf5(AppContext.AppContext.MainForm, AppContext.AppContext.Eh2rxEFPYyi, AppContext.AppContext.SBFrxTS5Y8Q, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 58, messageArgs)
+                                    Dim ris As MsgBoxResult = DialogService.MessageBoxHelper.ds6rLSUjkf5(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 58, messageArgs)
                                 End If
 
                                 Return False
@@ -1301,7 +1301,7 @@ Namespace StripChart
                     If showMessages = True Then
 
                         Dim messageArgs As String() = {Str(CType(12, Byte))}
-                        Dim ris As MsgBoxResult = DialogService.MessageBoxHelper.ds6rLSUjkf5(AppContext.AppContext.MainForm, AppContext.AppContext.Eh2rxEFPYyi, AppContext.AppContext.SBFrxTS5Y8Q, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 59, messageArgs)
+                        Dim ris As MsgBoxResult = DialogService.MessageBoxHelper.ds6rLSUjkf5(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 59, messageArgs)
 
                     End If
 
@@ -2863,7 +2863,7 @@ Namespace StripChart
                         .Text = Stringa
                         .MarkShape = LegendMarkShape.Rectangle
                         .MarkFillStyle = New NColorFillStyle(ColorFromInt)
-                        .TextStyle.FontStyle = New NFontStyle(AppContext.AppContext.hkprSChWqov.Font.FontFamily.Name, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
+                        .TextStyle.FontStyle = New NFontStyle(AppContext.AppContext.MainForm.Font.FontFamily.Name, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
 
                     End With
 

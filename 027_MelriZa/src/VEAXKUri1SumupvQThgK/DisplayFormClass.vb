@@ -250,7 +250,7 @@ Namespace VEAXKUri1SumupvQThgK
 
                     Dim file_da_leggere As String = MelriZaCommonModule.FormStates(IdxWin).Base.DeviceCompleFileName_full
 
-                    Dim myECTLimitClass As New TalvaLor.ECTLimitsClass(AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.GridFilterService, AppContext.AppContext.RunningLocation, MelriZaCommonModule.OperatorName)
+                    Dim myECTLimitClass As New TalvaLor.ECTLimitsClass(AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.GridFilterService, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName)
                     If myECTLimitClass.Leggi_valori_formula_on_line(CType(AppContext.AppContext.MainForm, System.Windows.Forms.Form).Text, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), myform, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, file_da_leggere, 1, Dictionary_Variabili_da_Formula) = True Then
                         Error_on_formula = True
                     End If

@@ -506,7 +506,7 @@ RestoreUpdater:
             ' Every condition applies only to switching editing on. Switching it off is always
             ' allowed, except in stripchart mode, which never toggles.
             If Not MelriZaCommonModule.FormStates(CInt(Me.FormIndex)).Modifica_Abilitata Then
-                AppContext.AppContext.UpdatePermissions()
+                AccessControl.EditPermissions.UpdatePermissions(False)
                 If Not AccessControl.EditPermissions.CanEdit Then Exit Sub
                 If MelriZaCommonModule.FormStates(CInt(Me.FormIndex)).Frozen Then Exit Sub
                 If Me.HasEnabledWriters() Then Exit Sub

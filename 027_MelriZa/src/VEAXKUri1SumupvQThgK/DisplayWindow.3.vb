@@ -91,7 +91,7 @@ Partial Friend Class DisplayController
                 If MelriZaCommonModule.CurrentConfig.ChFormChannel <> "" And MelriZaCommonModule.ColumnDefinitions(0).Name <> "" Then
                     Dim fm As String = ""
 
-                    If MelriZaCommonModule.FormStates(FormIndex).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
+                    If MelriZaCommonModule.FormStates(FormIndex).setCurrentDtb(AppContext.MainForm, AppContext.RemoteDeviceManager, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
                         CalibrationTools.LoadColorSettings(MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
                         Dim pre As Boolean = False
                         DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, MelriZaCommonModule.CurrentConfig.ChFormDevice, fm)
@@ -179,7 +179,7 @@ Partial Friend Class DisplayController
                 If MelriZaCommonModule.CurrentConfig.ChFormDevice <> "" And MelriZaCommonModule.ColumnDefinitions(0).Name <> "" Then
                     Dim fm As String = ""
 
-                    If MelriZaCommonModule.FormStates(FormIndex).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
+                    If MelriZaCommonModule.FormStates(FormIndex).setCurrentDtb(AppContext.MainForm, AppContext.RemoteDeviceManager, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
                         Dim pre As Boolean = False
                         DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, MelriZaCommonModule.CurrentConfig.ChFormDevice, fm)
                         gn = 0
@@ -287,7 +287,7 @@ Partial Friend Class DisplayController
                     ' ELF-oriented devices must return a channel name. Other devices must return a
                     ' Position of 0 or more.
                     If MelriZaCommonModule.CurrentConfig.ChFormDevice <> "" And ((MelriZaCommonModule.ColumnDefinitions(0).Name <> "" And isElf) Or (MelriZaCommonModule.ColumnDefinitions(0).Position >= 0 And Not isElf)) Then
-                        If MelriZaCommonModule.FormStates(FormIndex).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
+                        If MelriZaCommonModule.FormStates(FormIndex).setCurrentDtb(AppContext.MainForm, AppContext.RemoteDeviceManager, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
                             CalibrationTools.LoadColorSettings(MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
                             Dim dtbbase As DataTable
                             Select Case tipo
@@ -338,7 +338,7 @@ Partial Friend Class DisplayController
                                 cCt.CtrlAggiornabile = False
                                 ' Here the calibration data is loaded before PushUndoState, so the
                                 ' undo snapshot already holds it.
-                                TryLoadCalibration(AppContext.SendErrorOrReport, cCt, dtbbase, MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, fm)
+                                TryLoadCalibration(AppContext.MainForm, cCt, dtbbase, MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, fm)
                                 PushUndoState(cCt)
                                 AppContext.Devices(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(MelriZaCommonModule.IsGridVisible, cCt)
                                 Select Case tipo
@@ -425,7 +425,7 @@ Partial Friend Class DisplayController
 
                     ' The database is selected from the value built by DbMis_set. If it fails, no
                     ' undo state is pushed and no control is added.
-                    If MelriZaCommonModule.FormStates(FormIndex).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, cCt.DbMisCompleto_get(), AppContext.DeviceCatalog) = True Then
+                    If MelriZaCommonModule.FormStates(FormIndex).setCurrentDtb(AppContext.MainForm, AppContext.RemoteDeviceManager, cCt.DbMisCompleto_get(), AppContext.DeviceCatalog) = True Then
                         ' Undo is pushed only once the database is selected.
                         PushUndoState(cCt)
                         Dim pre As Boolean = False

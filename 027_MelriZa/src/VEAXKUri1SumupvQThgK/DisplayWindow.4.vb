@@ -390,7 +390,7 @@ Partial Friend Class DisplayController
 
     Private Sub ReportErrorReason(ByVal ctrl As TalvaLor.CtrlWinClass)
         Dim text As String = ctrl.CustomDescription
-        Dim reason As TalvaLor.DisplayErrorReason = ctrl.NoCommunicationDictionaryID(MelriZaCommonModule.IsGridVisible, ApplicationRuntime.PollingModule.IsCalibrationRunning, AppContext.AppContext.CommunicationStatus(0), MelriZaCommonModule.FormStates(FormIndex).Base.Parola_Ok)
+        Dim reason As TalvaLor.DisplayErrorReason = ctrl.NoCommunicationDictionaryID(MelriZaCommonModule.IsGridVisible, ApplicationRuntime.PollingModule.IsCalibrationRunning, AppContext.AppContext.Devices(0), MelriZaCommonModule.FormStates(FormIndex).Base.Parola_Ok)
         ' A reason of 0 adds no text. A reason above 0 indexes ErrorReasonTexts and is appended
         ' after a blank line, for example "Pump" + blank line + reason text.
         If reason > 0 Then text = text & Environment.NewLine & Environment.NewLine & AppContext.AppContext.ErrorReasonTexts(reason)

@@ -505,7 +505,7 @@ Partial Friend Class DisplayController
             ' window editor and no area selection starts.
             If CalibrationTools.IsLocked And Not (FormStates(FormIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE) Then
                 ' pipe per invio dati strumento per reg posizioni in window editor
-                ShowPopupAt(AppContext.AppContext.EditorForm, e.X, e.Y)
+                ShowPopupAt(AppContext.AppContext.MainForm, e.X, e.Y)
                 Exit Sub
             End If
             ' gestione aree selezione

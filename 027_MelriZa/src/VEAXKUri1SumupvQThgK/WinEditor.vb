@@ -346,11 +346,11 @@ Namespace VEAXKUri1SumupvQThgK
 
         Public Sub LogChildFormBounds()
             If Not MelriZaCommonModule.FormStates(FormIndex).RealChild Then
-                AppContext.AppContext.DisplayWindowsCoord()
+                AppContext.AppContext.ClearStatusText()
             Else
                 ' Logs corners and size. Left 10, Top 20, Width 300, Height 200 gives x1 10, y1
                 ' 20, x2 310, y2 220, dx 300, dy 200.
-                AppContext.AppContext.ShowWindowCoords(" x1: " & CType(ChildForm, MelriZa.ChildForm_NATIVE).Left.ToString & " y1: " & CType(ChildForm, MelriZa.ChildForm_NATIVE).Top.ToString & " x2: " & (CType(ChildForm, MelriZa.ChildForm_NATIVE).Left + CType(ChildForm, MelriZa.ChildForm_NATIVE).Width).ToString & " y2: " & (CType(ChildForm, MelriZa.ChildForm_NATIVE).Top + CType(ChildForm, MelriZa.ChildForm_NATIVE).Height).ToString & " dx: " & CType(ChildForm, MelriZa.ChildForm_NATIVE).Width.ToString & " dy: " & CType(ChildForm, MelriZa.ChildForm_NATIVE).Height.ToString)
+                AppContext.AppContext.SetStatusText(" x1: " & CType(ChildForm, MelriZa.ChildForm_NATIVE).Left.ToString & " y1: " & CType(ChildForm, MelriZa.ChildForm_NATIVE).Top.ToString & " x2: " & (CType(ChildForm, MelriZa.ChildForm_NATIVE).Left + CType(ChildForm, MelriZa.ChildForm_NATIVE).Width).ToString & " y2: " & (CType(ChildForm, MelriZa.ChildForm_NATIVE).Top + CType(ChildForm, MelriZa.ChildForm_NATIVE).Height).ToString & " dx: " & CType(ChildForm, MelriZa.ChildForm_NATIVE).Width.ToString & " dy: " & CType(ChildForm, MelriZa.ChildForm_NATIVE).Height.ToString)
             End If
         End Sub
 
@@ -371,7 +371,7 @@ Namespace VEAXKUri1SumupvQThgK
             _isActive = False
 
             SyncChildBounds()
-            AppContext.AppContext.DisplayWindowsCoord()
+            AppContext.AppContext.ClearStatusText()
 
         End Sub
 

@@ -139,7 +139,7 @@ Partial Friend Class DisplayController
             Case 512, 768, 1280
                 'interrogo il flag ElfOriented per vedere se visualizzare o meno lo slider
                 If MyctrlWin.DbMisBasePuro_get() <> "" Then
-                    Dim NFV As Integer = AppContext.AllDevices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(MyctrlWin, AppContext.AllDevices(0).ECTCommObj.DevIDVAR.Item(MyctrlWin.DbMisBasePuro_get()).ElfOriented)
+                    Dim NFV As Integer = AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(MyctrlWin, AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(MyctrlWin.DbMisBasePuro_get()).ElfOriented)
                     Select Case NFV
                         Case 1, 2, 4, 8
                             'visualizzo lo slider, pulsanti e possibilita poteziometro
@@ -521,8 +521,8 @@ Partial Friend Class DisplayController
         For Each ctrlWin As CtrlWinClass In ControlCache(FormIndex).Values
             If ctrlWin.Selected Then
                 'punto di riferimento:  per ogni punto di riferimento
-                ctrlWin.dx_vertice_selezione = ctrlWin.posx - MyX_del_rettangolo_dei_controlli_selezionati * AppContext.UnitadiMisuraAsseX
-                ctrlWin.dy_vertice_selezione = ctrlWin.posy - MyY_del_rettangolo_dei_controlli_selezionati * AppContext.UnitadiMisuraAsseY
+                ctrlWin.dx_vertice_selezione = ctrlWin.posx - MyX_del_rettangolo_dei_controlli_selezionati * AppContext.ScaleX
+                ctrlWin.dy_vertice_selezione = ctrlWin.posy - MyY_del_rettangolo_dei_controlli_selezionati * AppContext.ScaleY
             End If
         Next
 
@@ -561,8 +561,8 @@ Partial Friend Class DisplayController
                     If Not undorefresh Then
                         ' undorefresh leaves positions as they are and records no redo snapshot,
                         ' but an undo snapshot is still pushed above.
-                        ctrlwincfg_temp.posx = ctrlwincfg_temp.dx_vertice_selezione + actionX * AppContext.UnitadiMisuraAsseX
-                        ctrlwincfg_temp.posy = ctrlwincfg_temp.dy_vertice_selezione + actionY * AppContext.UnitadiMisuraAsseY
+                        ctrlwincfg_temp.posx = ctrlwincfg_temp.dx_vertice_selezione + actionX * AppContext.ScaleX
+                        ctrlwincfg_temp.posy = ctrlwincfg_temp.dy_vertice_selezione + actionY * AppContext.ScaleY
                     End If
 
                     Dim ctrl As System.Windows.Forms.Control = New System.Windows.Forms.Control
@@ -632,8 +632,8 @@ Partial Friend Class DisplayController
         For Each ctrlWin As CtrlWinClass In ControlCache(FormIndex).Values
             If ctrlWin.Selected Then
                 'punto di riferimento:  per ogni punto di riferimento
-                ctrlWin.dx_vertice_selezione = ctrlWin.posx - MyX_del_rettangolo_dei_controlli_selezionati * AppContext.UnitadiMisuraAsseX
-                ctrlWin.dy_vertice_selezione = ctrlWin.posy - MyY_del_rettangolo_dei_controlli_selezionati * AppContext.UnitadiMisuraAsseY
+                ctrlWin.dx_vertice_selezione = ctrlWin.posx - MyX_del_rettangolo_dei_controlli_selezionati * AppContext.ScaleX
+                ctrlWin.dy_vertice_selezione = ctrlWin.posy - MyY_del_rettangolo_dei_controlli_selezionati * AppContext.ScaleY
             End If
         Next
 

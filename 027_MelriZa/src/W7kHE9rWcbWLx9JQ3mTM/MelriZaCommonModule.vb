@@ -565,4 +565,8 @@ Partial Friend Module MelriZaCommonModule
     Public ShutdownRequested As Boolean
 
 End Module
+''' <summary>What MelriZaCommonModule.TimerIntervalMs holds for a calibration array: Connected (0) writes each change to the ECU at once.</summary>
+Public Enum OperationMode
+    Connected = 0
+End Enum
 End Namespace

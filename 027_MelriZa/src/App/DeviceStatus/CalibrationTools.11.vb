@@ -42,7 +42,7 @@ Partial Module CalibrationTools
                                     ' returns True.
                                     ReDim Preserve ExcludedTitles(UBound(ExcludedTitles) + 1)
                                     ExcludedTitles(UBound(ExcludedTitles)) = AppContext.AppContext.LoadPhrase("frmInfoECU", "DEVICENAME", Nothing) & " " & nomeFile
-                                    If MelriZaCommonModule.FormStates(k.windowindex).setCurrentDtb(AppContext.AppContext.CurrentDtb, AppContext.AppContext.NoDb, devicename, AppContext.AppContext.DeviceCatalog) = True Then
+                                    If MelriZaCommonModule.FormStates(k.windowindex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, devicename, AppContext.AppContext.DeviceCatalog) = True Then
                                         Dim misbasepuro As String = ""
                                         Dim DeviceIsEncrypted As Boolean = False
                                         DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).PelveDex, ClientHelpers.ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, DeviceIsEncrypted, True, True, MelriZaCommonModule.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, k.DbMisCompleto_get, misbasepuro)

@@ -128,9 +128,9 @@ Partial Module CalibrationTools
             Exit Sub
         End If
 
-        Dim ForceSelectSourceIfAlreadyOpened As Integer = AppContext.AppContext.ForceSelectSource
+        Dim ForceSelectSourceIfAlreadyOpened As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface = AppContext.AppContext.RemoteDeviceManager
         ' The channel settings are reloaded only when setCurrentDtb returns True.
-        If FormStates(ctrlWin.windowindex).setCurrentDtb(AppContext.AppContext.CurrentDatabase, ForceSelectSourceIfAlreadyOpened, ChannelDb, AppContext.AppContext.DeviceCatalog) Then
+        If FormStates(ctrlWin.windowindex).setCurrentDtb(AppContext.AppContext.MainForm, ForceSelectSourceIfAlreadyOpened, ChannelDb, AppContext.AppContext.DeviceCatalog) Then
 
             'se sono qui il DB del canale è cambiato, devo lo cambiare solo se non sono 
             'in un grafico o se sono in edit rete, perchè se è fisso va bene e se voglio modificare le proprietà lo devo inhibire

@@ -80,7 +80,7 @@ Partial Module CalibrationTools
     ''' Sposta il flag relativo al sostituire il pannello tra grafico o multi grafico
     ''' </summary>
     Public Sub OnSplitterExpandedChanged(sender As System.Object, e As DevComponents.DotNetBar.ExpandedChangeEventArgs)
-        If (AppContext.AppContext.LJurShG1IXs) Then
+        If (AppContext.AppContext.FormLoaded) Then
 
             Dim sharedData As EvmeLor = AppContext.AppContext.DeviceCatalog
             Dim remoteInterface As IRemoteDeviceManagementInterface = AppContext.AppContext.RemoteDeviceManager

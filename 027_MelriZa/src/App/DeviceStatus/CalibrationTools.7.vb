@@ -256,7 +256,7 @@ Partial Module CalibrationTools
                                 attuale += 1
 
                                 ' Progress shows the 1-based number of the record being written.
-                                AppContext.AppContext.WaitForm.pazienza.Value = attuale
+                                AppContext.AppContext.MainForm.pazienza.Value = attuale
                                 Dim valtipo As Int16 = ctrl.tipo
 
                                 ' This selects the record to write. attuale counts only updatable
@@ -581,7 +581,7 @@ Partial Module CalibrationTools
                             If ctrl.CtrlAggiornabile Then
                                 attuale += 1
 
-                                AppContext.AppContext.WaitForm.pazienza.Value = attuale
+                                AppContext.AppContext.MainForm.pazienza.Value = attuale
 
                                 d_lm.EFIDtbTableRecordsPointerOut = attuale
                                 ' Calibration records get no ID field; the record position alone

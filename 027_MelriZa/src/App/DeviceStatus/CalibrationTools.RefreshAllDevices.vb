@@ -56,7 +56,7 @@ Partial Module CalibrationTools
 
         ' The poll timer stays off from here to the last line, so no tick fires while address
         ' tables and bindings are rebuilt.
-        AppContext.AppContext.PollTimer.Enabled = False
+        MainWindow.MainWindowModule.UpdateTimer.Enabled = False
 
         ' The caller's cursor is kept so it can be put back at the end.
         myCursor = System.Windows.Forms.Cursor.Current
@@ -701,7 +701,7 @@ Partial Module CalibrationTools
         ' The cursor and polling are restored only after every window has been handled.
         Cursor.Current = myCursor
 
-        AppContext.AppContext.PollTimer.Enabled = True
+        MainWindow.MainWindowModule.UpdateTimer.Enabled = True
     End Sub
 End Module
 End Namespace

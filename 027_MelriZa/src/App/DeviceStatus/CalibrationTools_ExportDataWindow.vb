@@ -235,7 +235,7 @@ Partial Module CalibrationTools
 
                             ' The progress value counts only the controls exported so far, not
                             ' every cached control.
-                            AppContext.AppContext.ProgressForm.pazienza.Value = l_TrackCountInt
+                            AppContext.AppContext.MainForm.pazienza.Value = l_TrackCountInt
 
                             Dim l_ComboSelectionInt As Short = l_CtrlWinClass.tipo
 
@@ -607,7 +607,7 @@ Partial Module CalibrationTools
                         If l_CtrlWinClass.CtrlAggiornabile Then
                             l_TrackCountInt += 1
 
-                            AppContext.AppContext.ProgressForm.pazienza.Value = l_TrackCountInt
+                            AppContext.AppContext.MainForm.pazienza.Value = l_TrackCountInt
 
                             ' The calibration type code selects the table: 103 CalibrationValue,
                             ' 104 CalibrationCurve, 105 CalibrationMap.

@@ -376,7 +376,7 @@ ErrorHandler:
 
                         Dim noParams() As String = {}
                         ' Opening failed, so the user is told and the link stays down.
-                        Dim risposta As MsgBoxResult = DialogService.MessageBoxHelper.Messaggio(AppContext.AppContext.DataPath, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, vbOKOnly, 13S, noParams)
+                        Dim risposta As MsgBoxResult = DialogService.MessageBoxHelper.Messaggio(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, vbOKOnly, 13S, noParams)
                         IsConnected = False
                     End If
 
@@ -515,7 +515,7 @@ ErrorHandler:
         ' (negative), so each knob is resolved once.
         If AppContext.AppContext.Devices(0).ECTCommObj.StoElfNameValidoRigido(knob.DbMisBasePuro_get(), channelId) And knob.CorrectionTypeDaDDBReadOnly < 0 Then
 
-            If FormStates(knob.windowindex).setCurrentDtb(AppContext.AppContext.DataPath, AppContext.AppContext.DataProvider, knob.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
+            If FormStates(knob.windowindex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, knob.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
 
                 'ok: carico il record
                 Dim dtb As DataTable = FormStates(knob.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels")
@@ -725,7 +725,7 @@ ErrorHandler:
                         Exit Sub
                     End If
 
-                    If ApplicationRuntime.PollingModule.ShutdownRequested Then
+                    If MelriZaCommonModule.ShutdownRequested Then
 
                         Try
 
@@ -742,7 +742,7 @@ ErrorHandler:
                         End Try
                         ' Cleared whether or not "!" was written, so a failed write is not
                         ' retried.
-                        ApplicationRuntime.PollingModule.ShutdownRequested = False
+                        MelriZaCommonModule.ShutdownRequested = False
 
                     Else
                         If DeviceType = 2 Then
@@ -1462,7 +1462,7 @@ ErrorHandler:
 
                 If targetUser <> "" Then
                     If SendShutdownFrame() Then
-                        ApplicationRuntime.PollingModule.ShutdownRequested = False
+                        MelriZaCommonModule.ShutdownRequested = False
 
                     End If
                 End If
