@@ -302,7 +302,7 @@ Namespace ApplicationRuntime
                         IsUpdateCompleted = False
                         ReadChannelValues()
                         If UseAsyncReads Then
-                            If Not AppContext.AppContext.MainForm.GetReadWorker().IsBusy Then
+                            If Not AppContext.AppContext.MainForm.DataListBackgroundReader.IsBusy Then
                                 If Not (IsUpdateInProgress Or IsUpdateCompleted) Then RunUpdateCycle()
                             End If
                         Else
@@ -722,7 +722,7 @@ Namespace ApplicationRuntime
                                         failedPot.iniziotabella = 0
                                         failedPot.MySideGrid.Visible = False
                                         failedPot.MyLayout.ColumnStyles(1).Width = 0
-                                        CalibrationTableTools.LoadSideTable(False, control, 1100, False, False)
+                                        CalibrationTableTools.UpdatePotentiometerTable(False, control, 1100, False, False)
                                     End If
                                     If failedPot.BreakPoint1_ReferenceChannel.TemporaryChannelID <> "" Then failedPot.BreakPoint1_ReferenceChannel.AzzeraValore()
                                     If failedPot.BreakPoint2_ReferenceChannel.TemporaryChannelID <> "" Then failedPot.BreakPoint2_ReferenceChannel.AzzeraValore()
@@ -738,7 +738,7 @@ Namespace ApplicationRuntime
                                     ' triggers exactly one reload.
                                     If KnobController.HasCalibrationPassword(control) And Not loadedPot.tabellaCollegatacaricataCorrettamente And Not (loadedPot.condizioneReferenceChannel = 2) Then
                                         MelriZaCommonModule.ItemControllers(control.windowindex).PrepareOperation()
-                                        CalibrationTableTools.LoadSideTable(False, control, 1100, False, False)
+                                        CalibrationTableTools.UpdatePotentiometerTable(False, control, 1100, False, False)
                                     End If
                                 End If
                             End If
@@ -1545,7 +1545,7 @@ Namespace ApplicationRuntime
         ''' </summary>
         Public Function GetChannelAddress(ByVal control As CtrlWinClass, ByVal baseAddress As ULong) As AddressS
             Select Case MelriZaCommonModule.FormStates(control.windowindex).Sottomodalita_comunicazione
-                Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_NESSUNA_COMUNICAZIONE, MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_STANDARD
+                Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_INDEFINITA, MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY
                     Return control.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible)
                 Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE
                     Return CreateAddress(CULng(baseAddress + control.VarAddressAndSize.VarSource.CalibrationOffset))
@@ -1650,13 +1650,13 @@ Namespace ApplicationRuntime
             End If
             ' A new request is queued only when the worker is idle. Otherwise the Pending* arrays
             ' keep the previous request and this tick's plan is not sent.
-            If Not AppContext.AppContext.MainForm.GetReadWorker().IsBusy Then
+            If Not AppContext.AppContext.MainForm.DataListBackgroundReader.IsBusy Then
                 PendingVarLocations = varLocations
                 PendingDeviceInfos = deviceInfos
                 PendingVarCount = varCount
                 PendingDeviceCount = deviceCount
                 IsWorkerPending = True
-                AppContext.AppContext.MainForm.GetReadWorker().RunWorkerAsync()
+                AppContext.AppContext.MainForm.DataListBackgroundReader.RunWorkerAsync()
             End If
         End Sub
 
@@ -1699,7 +1699,7 @@ Namespace ApplicationRuntime
                                     rawDefault = control.CustomDatoDefaultInBinario_positivo
                                     ' The step count is the largest unsigned value that fits the
                                     ' variable. For example, 2 bytes give 256^2 - 1 = 65535.
-                                    stepCount = KnobController.IntegerPower(256, CShort(byteCount)) - 1
+                                    stepCount = KnobController.IntPower(256, CShort(byteCount)) - 1
                                     If Not (rawDefault < 0) Then
                                         convertedValue = CalibrationTableTools.ConvertCustomValue(control, rawDefault, stepCount)
                                         KnobController.StoreKnobRaw(control.PotSliderID, stepCount, CInt(MelriZaCommonModule.ItemControllers(i).GetMinLimit(control)), CInt(MelriZaCommonModule.ItemControllers(i).GetMaxLimit(control)), convertedValue, byteCount)
@@ -1798,7 +1798,7 @@ Namespace ApplicationRuntime
                                     Dim pot As MelriZa.Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(control.windowindex).FindPotentiometer(control.MyKeyInCollection, potFound)
                                     If control.ComePotenziometroHaTabellaLaterale() Then
                                         pot.tabellaCollegatacaricataCorrettamente = False
-                                        CalibrationTableTools.LoadSideTable(False, control, tableMode, False, False)
+                                        CalibrationTableTools.UpdatePotentiometerTable(False, control, tableMode, False, False)
                                     End If
                             End Select
                         End If

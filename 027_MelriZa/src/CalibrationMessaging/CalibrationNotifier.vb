@@ -137,7 +137,7 @@ Module CalibrationNotifier
                                                         ' NByte 4 covers 0x1020..0x1023; a change at 0x1022
                                                         ' of 8 bytes has its first byte inside, so the table
                                                         ' is reread.
-                                                        If (woA5lnrLJgb8DW7wwbYh.MessageBoxHelper.IsBetween(IIniz, changedStart, IFin) Or woA5lnrLJgb8DW7wwbYh.MessageBoxHelper.IsBetween(IIniz, (changedStart + changedSize - 1), IFin)) Then
+                                                        If (DialogService.MessageBoxHelper.IsBetween(IIniz, changedStart, IFin) Or DialogService.MessageBoxHelper.IsBetween(IIniz, (changedStart + changedSize - 1), IFin)) Then
                                                             Dim trovato As Boolean
                                                             Dim Tabella_Array As Controllo_tipo_CalibrationArray = MelriZaCommonModule.ItemControllers(c.windowindex).GetCalibrationArray(c.MyKeyInCollection, trovato)
                                                             If trovato Then
@@ -173,7 +173,7 @@ Module CalibrationNotifier
                                                         Dim IIniz As UInt64 = c.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue
                                                         Dim IFin As UInt64 = CType(c.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue + c.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible) - 1, UInt64)
                                                         LeggiDatiArrayElementValuesDataRow = Nothing
-                                                        If (woA5lnrLJgb8DW7wwbYh.MessageBoxHelper.IsBetween(IIniz, changedStart, IFin) Or woA5lnrLJgb8DW7wwbYh.MessageBoxHelper.IsBetween(IIniz, (changedStart + changedSize - 1), IFin)) Then
+                                                        If (DialogService.MessageBoxHelper.IsBetween(IIniz, changedStart, IFin) Or DialogService.MessageBoxHelper.IsBetween(IIniz, (changedStart + changedSize - 1), IFin)) Then
                                                             ' Switches the variable to continuous reading and
                                                             ' clears the last read result so the value is
                                                             ' fetched again.
@@ -204,11 +204,11 @@ Module CalibrationNotifier
                                             If tabella.DataRow_Size > 0 Then
                                                 Dim IIniz As UInt64 = CType(tabella.iniziotabella + tabella.DataRow_OffsetByte, UInt64)
                                                 Dim IFin As UInt64 = CType((IIniz + tabella.DataRow_Size) - 1, UInt64)
-                                                If (woA5lnrLJgb8DW7wwbYh.MessageBoxHelper.IsBetween(IIniz, changedStart, IFin) Or woA5lnrLJgb8DW7wwbYh.MessageBoxHelper.IsBetween(IIniz, (changedStart + changedSize - 1), IFin)) Then
+                                                If (DialogService.MessageBoxHelper.IsBetween(IIniz, changedStart, IFin) Or DialogService.MessageBoxHelper.IsBetween(IIniz, (changedStart + changedSize - 1), IFin)) Then
                                                     ' Cleared first, so that after LoadLinkedTable it
                                                     ' reports only the outcome of this reload.
                                                     tabella.tabellaCollegatacaricataCorrettamente = False
-                                                    PotentiometerCalibration.CalibrationTableTools.LoadLinkedTable(False, c, CType(1100, Short), True, False)
+                                                    PotentiometerCalibration.CalibrationTableTools.UpdatePotentiometerTable(False, c, CType(1100, Short), True, False)
                                                     App.KnobControl.KnobController.RecalculateKnobRange(index, c)
                                                     ' The last-edit markers are reset only when the
                                                     ' linked table reloaded correctly.

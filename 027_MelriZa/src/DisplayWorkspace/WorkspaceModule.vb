@@ -191,8 +191,8 @@ Module WorkspaceModule
             If MelriZaCommonModule.FormStates(intCounter).Loaded Then
                 If MelriZaCommonModule.ItemControllers(intCounter).IsOpen Then
                     Select Case MelriZaCommonModule.FormStates(intCounter).Sottomodalita_comunicazione
-                        Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_VISUALIZZAZIONE, _
-                            DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CARATTERE
+                        Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY, _
+                            DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
                             Try
                                 With ds.Tables("DisplayContents")
                                     Dim dr As DataRow
@@ -438,8 +438,8 @@ Module WorkspaceModule
         For intCounter As Integer = 0 To UBound(MelriZaCommonModule.FormStates, 1)
             If MelriZaCommonModule.FormStates(intCounter).Loaded Then
                 Select Case MelriZaCommonModule.FormStates(intCounter).Sottomodalita_comunicazione
-                    Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_VISUALIZZAZIONE, _
-                        DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CARATTERE
+                    Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY, _
+                        DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
                         ' Windows on the hidden tab go to DisplayFloatingContents without a
                         ' PageIndex or BarIndex. All other windows keep their page and, in docked
                         ' mode, their bar.

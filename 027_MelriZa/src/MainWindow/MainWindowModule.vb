@@ -124,7 +124,7 @@ Module MainWindowModule
         ' No refresh runs while the asynchronous device list read is busy, or while
         ' OnDeviceListLoaded is handling its completion.
         If PollingModule.UseAsyncReads Then
-            If AppContext.AppContext.MainForm.GetDeviceListWorker().IsBusy Then
+            If AppContext.AppContext.MainForm.DataListBackgroundReader.IsBusy Then
                 Exit Sub
             End If
         End If
@@ -157,7 +157,7 @@ Module MainWindowModule
         If KnobController.RetryPending Then
             KnobController.RetryHandshake()
         End If
-        If PollingModule.SerialRetryPending Then
+        If KnobController.RetryPending Then
             KnobController.RetrySerialHandshake()
         End If
 
@@ -202,8 +202,8 @@ Module MainWindowModule
                 For formIndex As Integer = 0 To maxForm
                     If MelriZaCommonModule.FormStates(formIndex).Loaded Then
                         Select Case MelriZaCommonModule.FormStates(formIndex).Sottomodalita_comunicazione
-                            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_NORMALE, _
-                                DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_TEST
+                            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY, _
+                                DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
                                 ' Normal and test mode windows act only when Index is 1. Only type
                                 ' 6 updatable controls whose CalibrationType equals the request
                                 ' category are affected, which means 1 here.
@@ -265,8 +265,8 @@ Module MainWindowModule
                 For formIndex As Integer = 0 To maxForm
                     If MelriZaCommonModule.FormStates(formIndex).Loaded Then
                         Select Case MelriZaCommonModule.FormStates(formIndex).Sottomodalita_comunicazione
-                            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_NORMALE, _
-                                DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_TEST
+                            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY, _
+                                DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
                                 If ActiveWindowProvider.CalibrationReloadRequest.Index = 1 Then
                                     For Each ctrl As CtrlWinClass In MelriZaCommonModule.ControlCache(formIndex).Values
                                         If ctrl.CtrlAggiornabile Then
@@ -397,7 +397,7 @@ Module MainWindowModule
                 If Not AppContext.AppContext.Devices(0).Connected Then
                     PollingModule.ConnectToServer(AppContext.AppContext.Devices(0))
                     CalibrationTools.ApplyLogoAndRefresh(True)
-                    PollingModule.InitializeDevices()
+                    PollingModule.RefreshEnabledDeviceTables()
                     CalibrationTools.NotifyLoadedDevices()
                     If AppContext.AppContext.Devices(0).Connected Then
                         MelriZaCommonModule.IsGridVisible = True
@@ -432,7 +432,7 @@ Module MainWindowModule
                     ' Runs whether the retries succeeded or not; only the grid and edit rights
                     ' depend on the final connection state.
                     CalibrationTools.ApplyLogoAndRefresh(True)
-                    PollingModule.InitializeDevices()
+                    PollingModule.RefreshEnabledDeviceTables()
                     CalibrationTools.NotifyLoadedDevices()
                     If AppContext.AppContext.Devices(0).Connected Then
                         MelriZaCommonModule.IsGridVisible = True
@@ -1038,7 +1038,7 @@ Module MainWindowModule
             End If
 
             If e.KeyCode = System.Windows.Forms.Keys.D AndAlso My.Computer.Keyboard.AltKeyDown Then
-                Call ActiveWindowProvider.ShowDebugWindow(sender, Nothing)
+                AppContext.AppContext.MainForm.debugbutton.PerformClick()
             End If
 
             MelriZaCommonModule.MemoryLimit = My.Computer.Clock.TickCount
@@ -1241,7 +1241,7 @@ Module MainWindowModule
 
         Select Case statoform
 
-            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_NORMALE
+            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY
 
                 MelriZaCommonModule.ItemControllers(iWinC).SelectControl(b_ccc_local)
 
@@ -1628,7 +1628,7 @@ Module MainWindowModule
 
         ' Options and toolbar state are applied however the dialog was closed.
         AppContext.AppContext.ApplyOptions()
-        Call ActiveWindowProvider.ApplyToolbarState(False)
+        Call CalibrationTools.UpdateCommandVisibility()
     End Sub
 
     Public Sub CloseDuplicateWindows()

@@ -53,17 +53,17 @@ Public Class clsWindowMessaging
                 ' The raw parameters are stored together with the caller flag so the receiver can
                 ' tell the request came by message. The protection string is reset to empty each
                 ' time.
-                ActiveWindowProvider.subPasswordClear.nWParam = m.WParam.ToInt32()
-                ActiveWindowProvider.subPasswordClear.nLParam = m.LParam.ToInt32()
-                ActiveWindowProvider.subPasswordClear.bCallbyWindowsMessaging = True
-                ActiveWindowProvider.subPasswordClear.strCalibrationProtectionStringforTouchScreenConfiguration = ""
+                ActiveWindowProvider.PasswordClearRequest.Category = m.WParam.ToInt32()
+                ActiveWindowProvider.PasswordClearRequest.Index = m.LParam.ToInt32()
+                ActiveWindowProvider.PasswordClearRequest.IsPending = True
+                ActiveWindowProvider.PasswordClearRequest.Message = ""
 
             Case CommonModuleAC.WM_ECTDN_NEW_CALIBRATION_PASSWORD
                 ' Same pattern as the clear request, for a new password.
-                ActiveWindowProvider.subPasswordNew.nWParam = m.WParam.ToInt32()
-                ActiveWindowProvider.subPasswordNew.nLParam = m.LParam.ToInt32()
-                ActiveWindowProvider.subPasswordNew.bCallbyWindowsMessaging = True
-                ActiveWindowProvider.subPasswordNew.strCalibrationProtectionStringforTouchScreenConfiguration = ""
+                ActiveWindowProvider.CalibrationReloadRequest.Category = m.WParam.ToInt32()
+                ActiveWindowProvider.CalibrationReloadRequest.Index = m.LParam.ToInt32()
+                ActiveWindowProvider.CalibrationReloadRequest.IsPending = True
+                ActiveWindowProvider.CalibrationReloadRequest.Message = ""
             Case CommonModuleAC.WM_ECTDN_SUSPENDCOMMUNICATION
                 ' Messages whose WParam is this display's own window id are ignored, and only
                 ' LParam 1 sets the flag.
@@ -157,7 +157,7 @@ Public Class clsWindowMessaging
                 'ETECT4-703
 
             Case CommonModuleAC.WM_ECTDN_CLOSE
-                AppContext.AppContext.MainForm.propertyFormMainNumber.Enabled = True
+                AppContext.AppContext.MainForm.MainToolStrip.Enabled = True
 
             Case CommonModuleAC.WM_ECTDN_NOTIFY_REQUEST
                 'avvisa quando sta per chiudere e esistono impianti da preservare: qua si va a controllare se anche gli altri display sono tutti pronti e fare o meno il close

@@ -627,5 +627,11 @@ Public Class frmMDI
     End Sub
 
 
+    ''' <summary>The theme of the display windows, switched off while a page is saved.</summary>
+    Private ReadOnly StyleManager1 As New DevComponents.DotNetBar.StyleManager()
+    Public Function GetStyleManager() As DevComponents.DotNetBar.StyleManager
+        Return StyleManager1
+    End Function
+
 End Class
 End Namespace

@@ -1238,7 +1238,7 @@ SkipAll:
 StoreDone:
 
         AppContext.AppContext.MainForm.StoreCommandEnabled = True
-        ApplicationRuntime.PollingModule.RefreshRequested = True
+        ApplicationRuntime.PollingModule.ScanStage = 0
 
         AppContext.AppContext.PollingEnabled = pollingWasEnabled
 

@@ -9,7 +9,7 @@ Imports CalneZa.MathModule
 Imports PotentiometerCalibration
 Imports qIvtJsrW8v5l3pMirm7C
 Imports W7kHE9rWcbWLx9JQ3mTM
-Imports woA5lnrLJgb8DW7wwbYh
+Imports CalneZa.MessageModule
 
 Namespace VEAXKUri1SumupvQThgK
 Partial Friend Class DisplayController
@@ -467,10 +467,10 @@ Partial Friend Class DisplayController
         ' An empty string is returned both when the key is unknown and when no tooltip is set.
         If MustChange Then
             'Tooltip già settato
-            If My.Forms.frmMDI.MdiSuperTooltip.GetSuperTooltip(TheControl) Is Nothing Then
+            If My.Forms.frmMDI.SuperTooltip1.GetSuperTooltip(TheControl) Is Nothing Then
                 Return ""
             Else
-                Return My.Forms.frmMDI.MdiSuperTooltip.GetSuperTooltip(TheControl).BodyText
+                Return My.Forms.frmMDI.SuperTooltip1.GetSuperTooltip(TheControl).BodyText
             End If
         End If
         Return ""
@@ -516,7 +516,7 @@ Partial Friend Class DisplayController
             texttooltip.CustomSize = New Size(CInt(sz.Width) + 4, CInt(sz.Height) + 4)
 
             texttooltip.BodyText = ByVal_s
-            My.Forms.frmMDI.MdiSuperTooltip.SetSuperTooltip(ca, texttooltip)
+            My.Forms.frmMDI.SuperTooltip1.SetSuperTooltip(ca, texttooltip)
 
             For Each c In ca.Controls
                 ' Each child gets its own SuperTooltipInfo, built from a fresh measurement.
@@ -525,7 +525,7 @@ Partial Friend Class DisplayController
         Else
 
             'Annullo il Tooltip: devo annullare il testo di tooltip ricorsivamente all'interno dei figli
-            My.Forms.frmMDI.MdiSuperTooltip.SetSuperTooltip(ca, Nothing)
+            My.Forms.frmMDI.SuperTooltip1.SetSuperTooltip(ca, Nothing)
             For Each c In ca.Controls
                 ApplyTooltipRecursive(c, ByVal_s)
             Next c

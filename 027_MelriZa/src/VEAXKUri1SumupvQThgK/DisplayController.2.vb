@@ -5,7 +5,7 @@ Imports System.Math
 Imports TalvaLor
 Imports MelriZa
 Imports App.DeviceStatus
-Imports woA5lnrLJgb8DW7wwbYh
+Imports CalneZa.MessageModule
 Namespace VEAXKUri1SumupvQThgK
 Partial Friend Class DisplayController
 #Region "Screen"

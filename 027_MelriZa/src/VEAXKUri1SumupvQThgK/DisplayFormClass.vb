@@ -356,9 +356,9 @@ Namespace VEAXKUri1SumupvQThgK
             MainWindow.MainWindowModule.IsUpdating = False
 
             Dim il_main_root_rstate As Boolean
-            il_main_root_rstate = AppContext.AppContext.MainForm.RootTabContainer().Enabled
+            il_main_root_rstate = AppContext.AppContext.MainForm.PagesTabStrip.Enabled
 
-            AppContext.AppContext.MainForm.RootTabContainer().Enabled = False
+            AppContext.AppContext.MainForm.PagesTabStrip.Enabled = False
 
             If ResolveKind() = App.DeviceStatus.CalibrationTools.LoadStatus.HorizontalView Then
                 ' la visualizzazione è in orizzontale in multifinestra
@@ -394,7 +394,7 @@ Namespace VEAXKUri1SumupvQThgK
                     ContentPanel.Refresh()
 
                     'Per aggiornare eventuale scrollbar multiwindow/ multifinestra
-                    Dim myTabContainer As MelriZa.UserControlTabContainer = App.DeviceStatus.CalibrationTools.FindPageByKey(ActiveWindowProvider.GetActiveWindowKey())
+                    Dim myTabContainer As MelriZa.UserControlTabContainer = App.DeviceStatus.CalibrationTools.FindPageByKey(ActiveWindowProvider.GetActivePageKey())
                     ' In multi-window view the tab container's bar must relayout to account for
                     ' the new scrollbar.
                     If myTabContainer IsNot Nothing Then
@@ -513,7 +513,7 @@ Namespace VEAXKUri1SumupvQThgK
 
             MainWindow.MainWindowModule.IsUpdating = avanzamento_bar
 
-            AppContext.AppContext.MainForm.RootTabContainer().Enabled = il_main_root_rstate
+            AppContext.AppContext.MainForm.PagesTabStrip.Enabled = il_main_root_rstate
 
             found_bar = False
             For Each controlmyformd As System.Windows.Forms.Control In ContentPanel.Controls

@@ -4,7 +4,7 @@ Imports CalneZa
 Imports CalneZa.ECTConst
 Imports App.DeviceStatus
 Imports App.KnobControl
-Imports B1GLpFrRqhsRiryP1Pjt
+Imports ApplicationRuntime
 Imports Calibration
 Imports CalibrationMessaging
 Imports ClientHelpers

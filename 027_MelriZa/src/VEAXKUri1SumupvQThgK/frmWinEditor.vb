@@ -6,7 +6,7 @@ Imports App.KnobControl
 Imports MenuHelpers
 Imports W7kHE9rWcbWLx9JQ3mTM
 Imports gLW5RSrSGkRMrniuSOLR
-Imports B1GLpFrRqhsRiryP1Pjt
+Imports ApplicationRuntime
 Imports qIvtJsrW8v5l3pMirm7C
 
 Namespace VEAXKUri1SumupvQThgK

@@ -76,7 +76,7 @@ Friend Module FormController
         wasCommunicating = App.KnobControl.KnobController.IsCommunicating
         If App.KnobControl.KnobController.IsCommunicating Then
             If App.KnobControl.KnobController.ScanMode = 1 Then
-                B1GLpFrRqhsRiryP1Pjt.PollingModule.RunPeriodicScan()
+                ApplicationRuntime.PollingModule.RunPeriodicScan()
             End If
         End If
 
@@ -152,7 +152,7 @@ Friend Module FormController
         If wasCommunicating Then
             wasCommunicating = False
             If App.KnobControl.KnobController.ScanMode = 1 Then
-                B1GLpFrRqhsRiryP1Pjt.PollingModule.RunPeriodicScan()
+                ApplicationRuntime.PollingModule.RunPeriodicScan()
             End If
         End If
     End Sub

@@ -561,8 +561,8 @@ Partial Module CalibrationTools
                     If IsNothing(BackgroundControl.BackgroundImage) = False Then
                         BackgroundControl.BackgroundImage = Nothing
                     End If
-                    If ActiveWindowProvider.BackGroundImageSaveComeCorrenteFilePath() <> "" Then
-                        Dim CurrTab As UserControlTabContainer = FindPageByKey(ActiveWindowProvider.BackGroundImageSaveComeCorrenteFilePath())
+                    If ActiveWindowProvider.GetActivePageKey() <> "" Then
+                        Dim CurrTab As UserControlTabContainer = FindPageByKey(ActiveWindowProvider.GetActivePageKey())
                         If CurrTab IsNot Nothing Then
                             CurrTab.AttivaDocumentiTabbati()
                         End If

@@ -520,7 +520,7 @@ Partial Friend Module CalibrationTools
                 Dim m_var_selected_channel_is_link_Log_liked As Boolean
                 ' Link variants read the flags of the linked channel, not of g_a_va_icon_sQDbPure
                 ' itself.
-                If ReadDeviceFlags(ActiveWindowProvider.GetLinkedChannelName(g_a_va_icon_sQDbPure), m_var_selected_channel_is_log_liked, m_var_selected_channel_is_link_Log_liked) = True Then
+                If ReadDeviceFlags(g_a_va_icon_sQDbPure, m_var_selected_channel_is_log_liked, m_var_selected_channel_is_link_Log_liked) = True Then
                     If IfNeededAddLogLinkToIcon = True Then
                         'sostituisco il valore del log con quello desiderato del link
                         m_var_selected_channel_is_link_Log_liked = TheNewFutureLogLinkDecision
@@ -598,7 +598,7 @@ Partial Friend Module CalibrationTools
 
                 Dim m_var_selected_channel_is_log_liked As Boolean
                 Dim m_var_selected_channel_is_link_Log_liked As Boolean
-                If ReadDeviceFlags(ActiveWindowProvider.GetLinkedChannelName(g_a_va_icon_sQDbPure), m_var_selected_channel_is_log_liked, m_var_selected_channel_is_link_Log_liked) = True Then
+                If ReadDeviceFlags(g_a_va_icon_sQDbPure, m_var_selected_channel_is_log_liked, m_var_selected_channel_is_link_Log_liked) = True Then
                     If IfNeededAddLogLinkToIcon = True Then
                         'sostituisco il valore del log con quello desiderato del link
                         m_var_selected_channel_is_link_Log_liked = TheNewFutureLogLinkDecision

@@ -1743,7 +1743,7 @@ Partial Module CalibrationTools
         UpdateCommunicationEnabled(winIndex)
         RefreshWindowControls(winIndex)
         If MelriZaCommonModule.IsGridVisible Then
-            PollingModule.RefreshGridChannels()
+            PollingModule.RefreshEnabledDeviceTables()
         End If
         KnobController.RecalculateKnobRanges(winIndex)
         PollingModule.UpdateGaugeChannels(winIndex)

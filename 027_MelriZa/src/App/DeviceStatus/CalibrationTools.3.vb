@@ -11,7 +11,7 @@ Imports MelriZa
 Imports W7kHE9rWcbWLx9JQ3mTM
 Imports gLW5RSrSGkRMrniuSOLR
 Imports ClientHelpers
-Imports woA5lnrLJgb8DW7wwbYh
+Imports CalneZa.MessageModule
 Namespace App.DeviceStatus
 Partial Module CalibrationTools
 

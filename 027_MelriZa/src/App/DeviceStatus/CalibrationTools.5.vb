@@ -133,8 +133,8 @@ Namespace App.DeviceStatus
         ''' either way.
         ''' </summary>
         Public Sub RefreshUpdatableState()
-            B1GLpFrRqhsRiryP1Pjt.PollingModule.IsLearningMode = HasUpdatableControls()
-            If B1GLpFrRqhsRiryP1Pjt.PollingModule.IsLearningMode = False Then
+            ApplicationRuntime.PollingModule.IsLearningMode = HasUpdatableControls()
+            If ApplicationRuntime.PollingModule.IsLearningMode = False Then
                 CalibrationLoader.StoredText = ""
                 CalibrationLoader.StoredCount = 0
             End If

@@ -35,18 +35,18 @@ Partial Module CalibrationTools
         ' All three sets of address tables are reset before any window is rebound.
         For nw = 0 To UBound(ApplicationRuntime.PollingModule.DeviceAddressTables)
 
-            ApplicationRuntime.PollingModule.DeviceAddressTables(nw).ResetTable()
+            ApplicationRuntime.PollingModule.DeviceAddressTables(nw).AllocateAddresses()
 
         Next
         For nw = 0 To UBound(ApplicationRuntime.PollingModule.SecondaryAddressTables)
 
-            ApplicationRuntime.PollingModule.SecondaryAddressTables(nw).ResetTable()
+            ApplicationRuntime.PollingModule.SecondaryAddressTables(nw).AllocateAddresses()
 
         Next nw
 
         For nw = 0 To UBound(ApplicationRuntime.PollingModule.TertiaryAddressTables)
 
-            ApplicationRuntime.PollingModule.TertiaryAddressTables(nw).ResetTable()
+            ApplicationRuntime.PollingModule.TertiaryAddressTables(nw).AllocateAddresses()
 
         Next nw
 

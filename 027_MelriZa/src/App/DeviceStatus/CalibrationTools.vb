@@ -111,9 +111,9 @@ Partial Module CalibrationTools
         '
         ' Chiude lo stato della finestra attiva
         '
-        If ActiveWindowProvider.CurrentWindow IsNot Nothing Then
-            ActiveWindowProvider.SaveCurrentWindow()
-            ActiveWindowProvider.SetCurrentWindowEnabled(False)
+        If ActiveWindowProvider.ActiveWindow IsNot Nothing Then
+            ActiveWindowProvider.CloseActiveWindow()
+            ActiveWindowProvider.SetWindowVisible(False)
         End If
 
         ' Exits with -1 before the cursor and global flags are changed, so nothing needs
@@ -1028,7 +1028,7 @@ Partial Module CalibrationTools
         RefreshWindowControls(newFormIndex)
 
         If IsGridVisible Then
-            ApplicationRuntime.PollingModule.RefreshVisibleGrids()
+            ApplicationRuntime.PollingModule.RefreshEnabledDeviceTables()
         End If
         '
         ' Caricamento degli oggetti nella finestra con avanzamento
