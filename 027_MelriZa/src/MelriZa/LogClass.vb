@@ -281,7 +281,7 @@ Public Class LogClass
             System.IO.File.Copy(TempHeaderFile, TempLogFile)
             ETLFileOpen(ModuloLog_FileNumber, TempLogFile, OpenMode.Append, OpenAccess.Default, OpenShare.LockWrite)
             ETLLogPrintLine(ModuloLog_FileNumber, " ")
-            ETLLogPrintLine(ModuloLog_FileNumber, "First Acquisition Time : " & DialogService.MessageBoxHelper.FormatValue(MyLOGSESSION.Sessione_DataInizioSessione, "MMM/dd/yyyy") & " , " & DialogService.MessageBoxHelper.FormatValue(MyLOGSESSION.Sessione_DataInizioSessione, "HH:mm:ss"))
+            ETLLogPrintLine(ModuloLog_FileNumber, "First Acquisition Time : " & Format(MyLOGSESSION.Sessione_DataInizioSessione, "MMM/dd/yyyy") & " , " & Format(MyLOGSESSION.Sessione_DataInizioSessione, "HH:mm:ss"))
             ETLFileClose(ModuloLog_FileNumber)
 
             'Accodo sul fondo il file temporaneo dei dati
@@ -296,7 +296,7 @@ Public Class LogClass
 
             ETLFileOpen(ModuloLog_FileNumber, TempLogFile, OpenMode.Append, OpenAccess.Default, OpenShare.LockWrite)
             ETLLogPrintLine(ModuloLog_FileNumber, " ")
-            ETLLogPrintLine(ModuloLog_FileNumber, "Last Acquisition Time : " & DialogService.MessageBoxHelper.FormatValue(MyLOGSESSION.Sessione_DataFineSessione, "MMM/dd/yyyy") & " , " & DialogService.MessageBoxHelper.FormatValue(MyLOGSESSION.Sessione_DataFineSessione, "HH:mm:ss"))
+            ETLLogPrintLine(ModuloLog_FileNumber, "Last Acquisition Time : " & Format(MyLOGSESSION.Sessione_DataFineSessione, "MMM/dd/yyyy") & " , " & Format(MyLOGSESSION.Sessione_DataFineSessione, "HH:mm:ss"))
             ETLFileClose(ModuloLog_FileNumber)
 
             start_Long = Environment.TickCount

@@ -7,15 +7,20 @@ Namespace MelriZa
 ''' tools reach them.
 ''' </summary>
 Module StartupModule
+    ''' <summary>The program's id among the suite's tools (its CalibrationModifier's AppID, the sender id of the main menu's suspend and resume messages).</summary>
+    Public Const ApplicationID As Integer = 3
+
     ''' <summary>Fills the globals; True when the main menu asked for the communication line (/ONLINE).</summary>
     Public Function Start(ByVal args As IEnumerable(Of String)) As Boolean
         Dim online As Boolean = args.Any(Function(a) UCase(Trim(a)) = "/ONLINE")
         ' The language of the menu texts (L0, L1...), which the code passes as OperatorName.
         MelriZaCommonModule.OperatorName = "L" & CStr(Val(RegistryUtilityModule.GetJalriRiaSettingRegistryValue("Default Language", 1)))
         EvneZa.CaricaFileMenu("MelriZa", AppContext.AppContext.LanguageData)
-        Dim starter As New RemoteDeviceManagementStartStop.RemoteDeviceManagementStartStopClass()
-        starter.InitRemoting(AppContext.AppContext.RemoteDeviceManager)
-        AppContext.AppContext.GridFilterService = New TalvaLor.CalibrationModifier(AppContext.AppContext.RemoteDeviceManager, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), 3)
+        EvneZa.CaricaFileMenu("MelsaVik", AppContext.AppContext.CommonMenu)
+        AppContext.AppContext.RemotingHost = New RemoteDeviceManagementStartStop.RemoteDeviceManagementStartStopClass()
+        AppContext.AppContext.RemotingHost.InitRemoting(AppContext.AppContext.RemoteDeviceManager)
+        AppContext.AppContext.ModalDialogForm = New CalneZa.AboutBox(My.Application.Info)
+        AppContext.AppContext.GridFilterService = New TalvaLor.CalibrationModifier(AppContext.AppContext.RemoteDeviceManager, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), ApplicationID)
         AppContext.AppContext.Devices = TalvaLor.EvneZa.GetIps(False)
         AppContext.AppContext.RunningFromExe = True
         Return online

@@ -67,7 +67,7 @@ Public Class clsWindowMessaging
             Case CommonModuleAC.WM_ECTDN_SUSPENDCOMMUNICATION
                 ' Messages whose WParam is this display's own window id are ignored, and only
                 ' LParam 1 sets the flag.
-                If Not (m.WParam.ToInt32() = DisplayWindowHelper.GetCurrentWindowId()) Then
+                If Not (m.WParam.ToInt32() = MelriZa.StartupModule.ApplicationID) Then
                     If m.LParam.ToInt32() = 1 Then
                         'TO AVOID RECURSIVE CALL
                         MelriZaCommonModule.IsLoaded = True
@@ -79,7 +79,7 @@ Public Class clsWindowMessaging
             Case CommonModuleAC.WM_ECTDN_RESUMECOMMUNICATION
                 ' Same filter as suspend: the display's own id is skipped and only LParam 1 clears
                 ' the flag.
-                If Not (m.WParam.ToInt32() = DisplayWindowHelper.GetCurrentWindowId()) Then
+                If Not (m.WParam.ToInt32() = MelriZa.StartupModule.ApplicationID) Then
                     If m.LParam.ToInt32() = 1 Then
                         'TO AVOID RECURSIVE CALL
                         MelriZaCommonModule.IsLoaded = False
@@ -153,7 +153,7 @@ Public Class clsWindowMessaging
                 MelriZaCommonModule.IsImporting = True
             Case CommonModuleAC.WM_ECTDN_RELOAD_DEVICE
                 'ETECT4-703
-                MelriZaCommonModule.Reload_Current_Device_new = True
+                MelriZaCommonModule.IsPrintPreview = True
                 'ETECT4-703
 
             Case CommonModuleAC.WM_ECTDN_CLOSE

@@ -1872,7 +1872,7 @@ DownloadDone:
             pot.BreakPoint1_SA_FactoryName = sourceRows(0).Item("FactoryName")
             pot.BreakPoint1_SA_Offset = sourceRows(0).Item("OffsetByte")
 
-            pot.BreakPoint1_SA_NbyteSingleValue = DialogService.MessageBoxHelper.GetRowByteCount(sourceRows(0))
+            pot.BreakPoint1_SA_NbyteSingleValue = DialogService.MessageBoxHelper.GetDataSize(sourceRows(0))
 
         Else
             ReDim sourceRows(0)
@@ -1969,7 +1969,7 @@ DownloadDone:
                 'TABELLA SHARED AXES
                 pot.BreakPoint2_SA_FactoryName = sourceRows(0).Item("FactoryName")
                 pot.BreakPoint2_SA_Offset = sourceRows(0).Item("OffsetByte")
-                pot.BreakPoint2_SA_Nbyte = DialogService.MessageBoxHelper.GetRowByteCount(sourceRows(0))
+                pot.BreakPoint2_SA_Nbyte = DialogService.MessageBoxHelper.GetDataSize(sourceRows(0))
 
             Else
                 ReDim sourceRows(0)

@@ -1284,7 +1284,7 @@ Namespace StripChart
                             Case Else
                                 If showMessages = True Then
                                     Dim messageArgs As String() = {}
-                                    Dim ris As MsgBoxResult = DialogService.MessageBoxHelper.ds6rLSUjkf5(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 58, messageArgs)
+                                    Dim ris As MsgBoxResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 58, messageArgs)
                                 End If
 
                                 Return False
@@ -1301,7 +1301,7 @@ Namespace StripChart
                     If showMessages = True Then
 
                         Dim messageArgs As String() = {Str(CType(12, Byte))}
-                        Dim ris As MsgBoxResult = DialogService.MessageBoxHelper.ds6rLSUjkf5(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 59, messageArgs)
+                        Dim ris As MsgBoxResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 59, messageArgs)
 
                     End If
 

@@ -71,7 +71,7 @@ Partial Module CalibrationTools
                 Dim sim(0) As String
                 sim(0) = "[" & n.DbMisCompleto_get & "]"
                 Dim risp As MsgBoxResult
-                risp = MessageBoxHelper.ShowLocalizedMessage(CurrentLanguage, MessageTable, MessageTitle, OperatorName, MsgBoxStyle.YesNo, 18, sim)
+                risp = MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, OperatorName, MsgBoxStyle.YesNo, 18, sim)
                 If risp = MsgBoxResult.Yes Then
                     CurrentConfig.ChannelName = ""
                     CurrentConfig.ChannelIndex = 0

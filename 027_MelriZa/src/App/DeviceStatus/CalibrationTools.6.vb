@@ -72,7 +72,7 @@ Partial Module CalibrationTools
 
             Do
 
-                newFilename = Trim(UCase(MessageBoxHelper.getFileNameByUser(AppContext.AppContext.MainForm,
+                newFilename = Trim(UCase(MessageBoxHelper.ReadInputValue(AppContext.AppContext.MainForm,
                                                                             AppContext.AppContext.LanguageData,
                                                                             AppContext.AppContext.LanguageData,
                                                                             MelriZaCommonModule.OperatorName,
@@ -150,7 +150,7 @@ Partial Module CalibrationTools
 
             While 1
 
-                newFilename = Trim(UCase(MessageBoxHelper.getFileNameByUser(AppContext.AppContext.MainForm,
+                newFilename = Trim(UCase(MessageBoxHelper.ReadInputValue(AppContext.AppContext.MainForm,
                                                                             AppContext.AppContext.LanguageData,
                                                                             AppContext.AppContext.LanguageData,
                                                                             MelriZaCommonModule.OperatorName,
