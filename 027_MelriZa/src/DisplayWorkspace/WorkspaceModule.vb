@@ -1362,3 +1362,12 @@ Module WorkspaceModule
     End Function
 End Module
 End Namespace
+
+Namespace DisplayWorkspace
+''' <summary>The message IDs of the workspace's messages.</summary>
+Module Language_String
+    Public Enum Identifier As Short
+        FILE_NOT_FOUND = 5
+    End Enum
+End Module
+End Namespace

@@ -86,11 +86,10 @@ Module EngineOnOffVersioning
         ' is resolved. It therefore ends up as it was, whatever the resolving call does to it.
         AddressRegister = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CalibrationTools.CalibrationSourceName).StaticTableStartAddress
         ' The resolution also returns the byte count, and that count sets both size fields below.
-        myStat.VarAddressAndSize.VarSource.set_FullAddressProperty(MelriZaCommonModule.IsGridVisible, AppContext.AppContext.Devices(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(MelriZaCommonModule.IsGridVisible, CalibrationTools.CalibrationSourceName, "", "", CalibrationTools.CachedKey, NumeroByte))
+        myStat.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible) = AppContext.AppContext.Devices(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(MelriZaCommonModule.IsGridVisible, CalibrationTools.CalibrationSourceName, "", "", CalibrationTools.CachedKey, NumeroByte)
         AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CalibrationTools.CalibrationSourceName).StaticTableStartAddress = AddressRegister
-        myStat.VarAddressAndSize.VarSource.set_VariableDesignedSize(MelriZaCommonModule.IsGridVisible, NumeroByte)
-        myStat.VarAddressAndSize.VarSource.set_CustomSize(MelriZaCommonModule.IsGridVisible, NumeroByte)
-
+        myStat.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible) = NumeroByte
+        myStat.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = NumeroByte
         Dim mDbMisName As String = ""
         Dim mBaseForm As String = ""
         Dim mCompleteForm As String = ""
@@ -195,10 +194,9 @@ Module EngineOnOffVersioning
                                 myStat.DbMis_set(mDbMisName, mBaseForm, mCompleteForm)
                                 ' The command register is resolved from XA_CommandAddress, not
                                 ' from the status address. Its byte count sizes the writes.
-                                myStat.VarAddressAndSize.VarSource.set_FullAddressProperty(MelriZaCommonModule.IsGridVisible, AppContext.AppContext.Devices(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(MelriZaCommonModule.IsGridVisible, mDbMisBasePuro, "", "", mEngineAddress, NumeroByte))
-                                myStat.VarAddressAndSize.VarSource.set_VariableDesignedSize(MelriZaCommonModule.IsGridVisible, NumeroByte)
-                                myStat.VarAddressAndSize.VarSource.set_CustomSize(MelriZaCommonModule.IsGridVisible, NumeroByte)
-
+                                myStat.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible) = AppContext.AppContext.Devices(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(MelriZaCommonModule.IsGridVisible, mDbMisBasePuro, "", "", mEngineAddress, NumeroByte)
+                                myStat.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible) = NumeroByte
+                                myStat.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = NumeroByte
                                 ' A status of 1 sends code 19 and a status of 0 sends code 18.
                                 ' Each is followed by the same pause, read-back and clear.
                                 Select Case Attiva

@@ -1224,7 +1224,7 @@ Module MainWindowModule
 
 
         ' The last opened window is closed before the target window is brought forward.
-        CalibrationTools.CloseWindowByIndex(CalibrationTools.LastOpenedWindowIndex)
+        CalibrationTools.CloseWindowByIndex(CalibrationTools.currentActivePageNO)
 
         Dim iWinC As Integer = b_ccc_local.windowindex
 
@@ -1842,5 +1842,9 @@ Module MainWindowModule
     End Function
 
 
+    ''' <summary>While the workspace of the start is loaded the toolbar stays off; frmMDI's Shown turns it on.</summary>
+    Public Sub DisableControl_OnLoadDisplayWorkspace()
+        If Not AppContext.AppContext.FormFirstLoaded Then AppContext.AppContext.MainForm.MainToolStrip.Enabled = False
+    End Sub
 End Module
 End Namespace

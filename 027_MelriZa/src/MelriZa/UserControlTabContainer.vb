@@ -102,5 +102,11 @@ Public Class UserControlTabContainer
             _barManager.Bars(i).Dock = If(i = _barManager.Bars.Count - 1, DockStyle.Fill, DockStyle.Left)
         Next
     End Sub
+    ''' <summary>Each document bar of the page shows a window: its first tab when none is selected.</summary>
+    Public Sub AttivaDocumentiTabbati()
+        For Each documentBar As Bar In _barManager.Bars
+            If documentBar.Items.Count > 0 AndAlso documentBar.SelectedDockTab < 0 Then documentBar.SelectedDockTab = 0
+        Next
+    End Sub
 End Class
 End Namespace

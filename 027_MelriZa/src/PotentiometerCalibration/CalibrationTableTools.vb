@@ -1129,11 +1129,11 @@ SkipAll:
 
             AppContext.AppContext.Devices(0).ECTCommObj.SCO_DisWren()
             Dim windowTitle As String
-            windowTitle = App.DeviceStatus.CalibrationTools.GetWindowTitle(FormManagement.FormController.ActiveControl)
+            windowTitle = App.DeviceStatus.CalibrationTools.GetWindowTitle(FormController.ActiveControl)
 
-            ' OpenCalibrationMap works on FormManagement.FormController.ActiveControl, not on the
+            ' OpenCalibrationMap works on FormController.ActiveControl, not on the
             ' control whose cell is being written.
-            If ApplicationRuntime.PollingModule.OpenCalibrationMap(windowIndex, pot.DeviceName, 1, FormManagement.FormController.ActiveControl.StoreDescriptorName, 1, pot.ContenutoCampoPerAperturaMappa, pot.Parola_richiesta, pot.IndirizzoAssolutoWwTabSelezionata, windowTitle, False) = True Then
+            If ApplicationRuntime.PollingModule.OpenCalibrationMap(windowIndex, pot.DeviceName, 1, FormController.ActiveControl.StoreDescriptorName, 1, pot.ContenutoCampoPerAperturaMappa, pot.Parola_richiesta, pot.IndirizzoAssolutoWwTabSelezionata, windowTitle, False) = True Then
                 startTime = My.Computer.Clock.TickCount
             End If
             AppContext.AppContext.Devices(0).ECTCommObj.SCO_EnWren()

@@ -75,7 +75,7 @@ Friend Module FormController
         ' when the panel opened.
         wasCommunicating = App.KnobControl.KnobController.IsCommunicating
         If App.KnobControl.KnobController.IsCommunicating Then
-            If App.KnobControl.KnobController.ScanMode = 1 Then
+            If App.KnobControl.KnobController.ConnectionMode = 1 Then
                 ApplicationRuntime.PollingModule.RunPeriodicScan()
             End If
         End If
@@ -151,7 +151,7 @@ Friend Module FormController
         End If
         If wasCommunicating Then
             wasCommunicating = False
-            If App.KnobControl.KnobController.ScanMode = 1 Then
+            If App.KnobControl.KnobController.ConnectionMode = 1 Then
                 ApplicationRuntime.PollingModule.RunPeriodicScan()
             End If
         End If

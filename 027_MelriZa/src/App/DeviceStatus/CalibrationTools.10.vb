@@ -294,7 +294,7 @@ Namespace App.DeviceStatus
 
                     For Each DockContainerItem In TabContainers
 
-                        For Each bar As DevComponents.DotNetBar.Bar In DockContainerItem.GetDotNetBarManager().Bars
+                        For Each bar As DevComponents.DotNetBar.Bar In DockContainerItem.GetBarManager().Bars
                             If bar.DockSide = DevComponents.DotNetBar.eDockSide.Document Then
 
                                 For Each button As DevComponents.DotNetBar.BaseItem In bar.Items
@@ -409,7 +409,7 @@ Namespace App.DeviceStatus
             ' This fallback also runs when no loaded page is online or the activation attempt
             ' threw. Fixed screens that don't match are deactivated here too.
             If Not ActivateWindowByIndex Then
-                For Each bar As DevComponents.DotNetBar.Bar In FixedScreensContainer.GetDotNetBarManager().Bars
+                For Each bar As DevComponents.DotNetBar.Bar In FixedScreensContainer.GetBarManager().Bars
                     If bar.DockSide = DevComponents.DotNetBar.eDockSide.Document Then
                         For Each button As DevComponents.DotNetBar.BaseItem In bar.Items
                             Dim WAS As ScreenContent = CType(CType(button, DevComponents.DotNetBar.DockContainerItem).Control, ScreenContent)

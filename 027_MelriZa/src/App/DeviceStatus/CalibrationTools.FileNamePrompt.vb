@@ -5,5 +5,8 @@ Partial Module CalibrationTools
         displays = 8
         fileNameOnly = 9
     End Enum
+
+    ''' <summary>The files whose device identity did not match, listed by the status bar's ID warning.</summary>
+    Public LoadedFiles As New List(Of String)
 End Module
 End Namespace

@@ -24,7 +24,7 @@ Partial Module CalibrationTools
         Dim ColCanaliNonSonoTUTTe1_elfVarType As Boolean
         Dim ControlloTrovato As Boolean
 
-        FormManagement.FormController.HideForm(True)
+        FormController.HideForm(True)
 
         ApplicationRuntime.PollingModule.ResetCalibrationPassages()
 
@@ -245,7 +245,7 @@ Partial Module CalibrationTools
                                     MelriZaCommonModule.ItemControllers(j).ReadAllControls("", False)
                                 End If
                                 MelriZaCommonModule.ItemControllers(j).DeselectAll()
-                                FormManagement.FormController.ActiveControl = Nothing
+                                FormController.ActiveControl = Nothing
                                 MelriZaCommonModule.ItemControllers(j).PendingItems.Clear()
                                 MelriZaCommonModule.ItemControllers(j).RefreshSelection(3, False)
 
@@ -664,7 +664,7 @@ Partial Module CalibrationTools
 
                             MelriZaCommonModule.ItemControllers(j).ReadAllControls("", False)
                             MelriZaCommonModule.ItemControllers(j).DeselectAll()
-                            FormManagement.FormController.ActiveControl = Nothing
+                            FormController.ActiveControl = Nothing
                             MelriZaCommonModule.ItemControllers(j).PendingItems.Clear()
                             MelriZaCommonModule.ItemControllers(j).RefreshSelection(3, False)
 
