@@ -38,6 +38,7 @@ Public Class frmMDI
         MainWindowModule.MainTabStrip = PagesTabStrip
         MainWindowModule.TabChangeTimer = EndTimer
         MainWindowModule.ContentPanel = FixedScreensContainer
+        FixedScreensContainer.Controls.Add(MelriZaCommonModule.FixedScreensContainer)
         MainWindowModule.SideSplitter = FixedScreensExpandableSplitter
         MainWindowModule.SideStatusStrip = LogFixedAreaStatusStrip
         MainWindowModule.PrimaryStatusStrip = LogStatusStrip

@@ -564,6 +564,8 @@ Partial Friend Module MelriZaCommonModule
     Public AuxiliaryFlag As Integer
     Public ShutdownRequested As Boolean
 
+    ''' <summary>The page of the fixed area (the main window's left panel): windows opened with no page name go there.</summary>
+    Public FixedScreensContainer As New UserControlTabContainer With {.PageKey = "", .Dock = DockStyle.Fill}
 End Module
 ''' <summary>What MelriZaCommonModule.TimerIntervalMs holds for a calibration array: Connected (0) writes each change to the ECU at once.</summary>
 Public Enum OperationMode

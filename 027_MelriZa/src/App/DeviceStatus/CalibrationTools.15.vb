@@ -90,7 +90,7 @@ Partial Module CalibrationTools
             ' The state is saved as the text "1" or "0".
             sharedData.Salva_Settaggi(remoteInterface, alterDevice, deviceName, "FixedScreensExpandableSplitter", "Expanded", CStr(CInt(MathModule.BoolToInt01(e.NewExpandedValue))).Trim, False, False)
 
-            MainWindow.MainWindowModule.fWerh2Z3x9C()
+            MainWindow.MainWindowModule.LayoutTabPages()
 
         End If
     End Sub

@@ -63,7 +63,7 @@ Partial Module CalibrationTools
                 ' A replacement already chosen for this device name and base name is reused, so
                 ' the operator is asked only once per pair.
                 If (Trim(UCase(row.Key)) = Trim(UCase(n.DbMisCompleto_get)) And row.Description = vart) Then
-                    alias_device_main_file_device = UCase(row.FilePath)
+                    alias_device_main_file_device = UCase(row.Value)
                     Exit For
                 End If
             Next
@@ -84,15 +84,15 @@ Partial Module CalibrationTools
                     CurrentConfig.IsReadOnly = False
                     CurrentConfig.MainFileDevice = LoadControlIfNonExistInModelDevice_MainFileDevice
                     CurrentConfig.IsSpecialControl = (n.tipo = 6)
-                    ' VirtualFormMode is forced on only while the device dialog is open and
+                    ' AppContext.AppContext.ChannelDialogMode is forced on only while the device dialog is open and
                     ' restored afterwards. The operator's choice comes back in
                     ' CurrentConfig.SelectedDevice.
                     Dim oldvirtualform As Boolean
-                    oldvirtualform = VirtualFormMode
-                    VirtualFormMode = True
+                    oldvirtualform = AppContext.AppContext.ChannelDialogMode
+                    AppContext.AppContext.ChannelDialogMode = True
                     RetryCount = num_form
                     Call frmDeviceChannel.ShowDialog(frmMDI)
-                    VirtualFormMode = oldvirtualform
+                    AppContext.AppContext.ChannelDialogMode = oldvirtualform
                     CurrentConfig.DeviceBaseName = ""
                     CurrentConfig.EfiId = tesm_dch
                     alias_device_main_file_device = DeviceCatalog.GetDevice_MainDevice_CompleteFormFullPath_FromUnknown(CurrentConfig.SelectedDevice)
@@ -103,13 +103,13 @@ Partial Module CalibrationTools
                         alias_device_main_file_device = Trim(UCase(alias_device_main_file_device))
                         Dim cajetita As NameValuePair
                         cajetita.Key = UCase(n.DbMisBase_get)
-                        cajetita.FilePath = UCase(alias_device_main_file_device)
+                        cajetita.Value = UCase(alias_device_main_file_device)
                         cajetita.Description = vart
                         aliasList.Add(cajetita)
-                        If FormStates(num_form).setCurrentDtb(CurrentLanguage, DeviceDirectory, alias_device_main_file_device, DeviceCatalog) Then
+                        If FormStates(num_form).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, alias_device_main_file_device, DeviceCatalog) Then
                             Dim expert_caricato As Boolean
                             expert_caricato = False
-                            DeviceProperties.Get_MainDevice_Properties_ByDeviceName(DeviceCatalog, Connections(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, IsGridVisible, expert_caricato, True, True, FormStates(num_form).update_controllo_da_vettore_DbDeviceDiverso.Dataset, FormStates(num_form).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, alias_device_main_file_device, DeviceName)
+                            DeviceProperties.Get_MainDevice_Properties_ByDeviceName(DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, IsGridVisible, expert_caricato, True, True, FormStates(num_form).update_controllo_da_vettore_DbDeviceDiverso.Dataset, FormStates(num_form).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, alias_device_main_file_device, DeviceName)
                         End If
                     Else
                         alias_device_main_file_device = ""
@@ -146,20 +146,20 @@ Partial Module CalibrationTools
             DbDevice = ""
             Call DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown(UCase(alias_device_main_file_device), DbBase, DbModel, DbDevice)
             Call n.DbMis_set(DbBase, DbModel, DbDevice)
-            If FormStates(num_form).setCurrentDtb(CurrentLanguage, DeviceDirectory, n.DbMisCompleto_get, DeviceCatalog) Then
+            If FormStates(num_form).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, n.DbMisCompleto_get, DeviceCatalog) Then
                 Dim expert_caricato As Boolean
                 expert_caricato = False
-                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(DeviceCatalog, Connections(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, IsGridVisible, expert_caricato, True, True, FormStates(num_form).update_controllo_da_vettore_DbDeviceDiverso.Dataset, FormStates(num_form).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, n.DbMisCompleto_get, DeviceName)
+                DeviceProperties.Get_MainDevice_Properties_ByDeviceName(DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, IsGridVisible, expert_caricato, True, True, FormStates(num_form).update_controllo_da_vettore_DbDeviceDiverso.Dataset, FormStates(num_form).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, n.DbMisCompleto_get, DeviceName)
             End If
         Else
             ' DeviceNamePrev holds the upper-cased name of the last device loaded. Consecutive
             ' rows on the same device skip reloading, so the caller must pass the same variable
             ' for every row.
             If UCase(n.DbMisCompleto_get) <> DeviceNamePrev Then
-                If FormStates(num_form).setCurrentDtb(CurrentLanguage, DeviceDirectory, n.DbMisCompleto_get, DeviceCatalog) Then
+                If FormStates(num_form).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, n.DbMisCompleto_get, DeviceCatalog) Then
                     Dim expert_caricato As Boolean
                     expert_caricato = False
-                    DeviceProperties.Get_MainDevice_Properties_ByDeviceName(DeviceCatalog, Connections(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, IsGridVisible, expert_caricato, True, True, FormStates(num_form).update_controllo_da_vettore_DbDeviceDiverso.Dataset, FormStates(num_form).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, n.DbMisCompleto_get, DeviceName)
+                    DeviceProperties.Get_MainDevice_Properties_ByDeviceName(DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, IsGridVisible, expert_caricato, True, True, FormStates(num_form).update_controllo_da_vettore_DbDeviceDiverso.Dataset, FormStates(num_form).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, n.DbMisCompleto_get, DeviceName)
                 End If
                 DeviceNamePrev = UCase(n.DbMisCompleto_get)
             End If
@@ -172,14 +172,14 @@ Partial Module CalibrationTools
             risultatone = False
             ' deviceList gets one entry per file path and base name pair. Duplicates are skipped.
             For Each row In deviceList
-                If (Trim(UCase(row.FilePath)) = Trim(UCase(n.DbMisCompleto_get)) And row.Description = n.DbMisBasePuro_get) Then
+                If (Trim(UCase(row.Value)) = Trim(UCase(n.DbMisCompleto_get)) And row.Description = n.DbMisBasePuro_get) Then
                     risultatone = True
                     Exit For
                 End If
             Next
             If risultatone = False Then
                 Dim rli As NameValuePair
-                rli.FilePath = Trim(UCase(n.DbMisCompleto_get))
+                rli.Value = Trim(UCase(n.DbMisCompleto_get))
                 rli.Description = n.DbMisBasePuro_get
                 rli.Key = ""
                 deviceList.Add(rli)
@@ -189,7 +189,7 @@ Partial Module CalibrationTools
         ' ELF-oriented devices: a "0X" address on tipo 11 or 13 is direct, combined with segment
         ' and offset when a factory name is set. Otherwise a factory name wins, then a static
         ' index, then plain segment and offset. Other devices ignore the factory name.
-        If Connections(0).ECTCommObj.DevIDVAR(n.DbMisBasePuro_get).ElfOriented Then
+        If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(n.DbMisBasePuro_get).ElfOriented Then
             If AddressString.ToUpper.StartsWith("0X") And (n.tipo = 11 Or n.tipo = 13) Then
                 If n.VarAddressAndSize.VarSource.FactoryName = "" Then
                     n.VarAddressAndSize.VarSource.Type = AddressType.DEA

@@ -110,7 +110,7 @@ Partial Module CalibrationTools
     Public Function CreateWindowForm(ByVal indice As Short, ByVal x As Integer, ByVal y As Integer, ByVal lungh As Integer, ByVal altezz As Integer, ByVal icona As Icon, ByVal barradima As String, ByVal barraditool As String, ByVal testoformattivo As String, ByVal maxBoxAttivato As Boolean, ByVal visibleParent As Boolean) As Boolean
 
         If indice >= 0 Then
-            DisplayList.Refresh()
+            AppContext.AppContext.MainForm.DisplayList.Invalidate()
             If ChildForms Is Nothing Then
                 ' The three arrays are grown together so one index addresses a window in each.
                 ' Preserve keeps windows already created, and the arrays are never shrunk.
@@ -148,7 +148,7 @@ Partial Module CalibrationTools
                     CType(ChildForms(indice), ChildForm_NATIVE).Top = y
                     CType(ChildForms(indice), ChildForm_NATIVE).Width = lungh
                     CType(ChildForms(indice), ChildForm_NATIVE).Height = altezz
-                    ItemControllers(indice) = New FinestraObj(CType(ChildForms(indice), ChildForm_NATIVE), CType(ChildForms(indice), ChildForm_NATIVE).MainContainer, indice) With {.IsFlagged = False}
+                    ItemControllers(indice) = New VEAXKUri1SumupvQThgK.DisplayController(CType(ChildForms(indice), ChildForm_NATIVE), CType(ChildForms(indice), ChildForm_NATIVE).MainContainer, indice) With {.IsFlagged = False}
                 Else
                     ChildForms(indice) = New ChildForm_METRO(indice)
                     CType(ChildForms(indice), ChildForm_METRO).MaximizeBox = maxBoxAttivato
@@ -167,7 +167,7 @@ Partial Module CalibrationTools
                     CType(ChildForms(indice), ChildForm_METRO).Top = y
                     CType(ChildForms(indice), ChildForm_METRO).Width = lungh
                     CType(ChildForms(indice), ChildForm_METRO).Height = altezz
-                    ItemControllers(indice) = New FinestraObj(CType(ChildForms(indice), ChildForm_METRO), CType(ChildForms(indice), ChildForm_METRO).MainContainer, indice) With {.IsFlagged = False}
+                    ItemControllers(indice) = New VEAXKUri1SumupvQThgK.DisplayController(CType(ChildForms(indice), ChildForm_METRO), CType(ChildForms(indice), ChildForm_METRO).MainContainer, indice) With {.IsFlagged = False}
                 End If
 
 
@@ -178,7 +178,7 @@ Partial Module CalibrationTools
                 ItemControllers(indice).PageKey = barradima
             Else
                 ScreenContents(indice) = New ScreenContent(indice) With {.Visible = False, .Text = NormalizeDevicePath(testoformattivo)}
-                Dim nuovaFinestra As New FinestraObj(ScreenContents(indice), ScreenContents(indice), indice)
+                Dim nuovaFinestra As New VEAXKUri1SumupvQThgK.DisplayController(ScreenContents(indice), ScreenContents(indice), indice)
                 nuovaFinestra.SetChildLeft(x)
                 nuovaFinestra.SetChildTop(y)
                 nuovaFinestra.SetChildWidth(lungh)
@@ -190,13 +190,13 @@ Partial Module CalibrationTools
                 ItemControllers(indice) = nuovaFinestra
 
                 Dim ucontroltabcontainer As UserControlTabContainer
-                ' With no tab name, the window goes to htab and is flagged. This sets it apart
+                ' With no tab name, the window goes to the fixed area and is flagged. This sets it apart
                 ' from windows placed on a named page.
                 If barradima <> "" Then
                     ucontroltabcontainer = FindPageByKey(barradima)
                     ItemControllers(indice).IsFlagged = False
                 Else
-                    ucontroltabcontainer = htab
+                    ucontroltabcontainer = FixedScreensContainer
                     ItemControllers(indice).IsFlagged = True
                 End If
 

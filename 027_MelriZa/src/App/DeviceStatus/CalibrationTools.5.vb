@@ -236,7 +236,7 @@ Namespace App.DeviceStatus
 
         Public Sub ApplyLogoAndRefresh(ByVal Verifica_TimeOut As Boolean)
             ApplyBackground(My.Resources.logo_200_2015)
-            RefreshDisplay()
+            BackgroundControl.Refresh()
         End Sub
 
         ''' <summary>
@@ -407,7 +407,7 @@ Namespace App.DeviceStatus
             If DeviceCatalog.DtbHaEngineOnOff(CalibrationSourceGuid) Then
                 Dim LogColor As Boolean = False
                 Dim User As Boolean
-                Dim StCode As ULong = EngineOnOffVersioning.ReadEngineStatus(User)
+                Dim StCode As ULong = EngineKeyboard.EngineOnOffVersioning.ReadEngineStatus(User)
 
                 ' The button is shown only for a non-user status of 0 or 1. A user status or any
                 ' other code hides it.

@@ -613,7 +613,7 @@ Partial Module CalibrationTools
 
             d_lm.Dispose()
             If windowImage IsNot Nothing Then
-                SaveWindowImage(windowImage, databasePath)
+                SaveJpegImage(windowImage, databasePath)
             End If
 
         End If

@@ -376,8 +376,8 @@ Partial Module CalibrationTools
 #Region " ANTEPRIMA A BASSA RISOLUZIONE NEL TREE DELCONTROLLO - array of bytes DALLA FOTO COMPRESSA "
 
     Private Sub SaveJpegImage(ByVal b As Bitmap, ByVal e As String)
-        ' Files are written only when Timeout is 1; otherwise the call does nothing.
-        If Timeout = 1 Then
+        ' Files are written only when the display preview option is on (1); otherwise the call does nothing.
+        If MelriZaCommonModule.DisplayPreviewEnable = 1 Then
             Try
                 ' The old file is deleted first, so Save always writes a new file. Any failure is
                 ' only printed, and the caller is not told about it.

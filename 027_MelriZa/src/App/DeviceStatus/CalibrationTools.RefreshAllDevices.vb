@@ -686,7 +686,7 @@ Partial Module CalibrationTools
 
         SelectLearnDatabase()
 
-        RefreshWindowMenu()
+        UpdateWindowMenu()
 
         ' Hide runs before show, so if both are pending the grids end up visible.
         If LogService.HideGridsPending Then

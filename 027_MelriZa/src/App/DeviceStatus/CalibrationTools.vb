@@ -830,7 +830,7 @@ Partial Module CalibrationTools
                 tmpCtrlWinClass.ID = auto
                 tmpCtrlWinClass.CtrlAggiornabile = True
 
-                XMLtoVARIABLE(CalibrationValue, tmpCtrlWinClass)
+                ReadPositionValues(CalibrationValue, tmpCtrlWinClass)
 
                 LoadDeviceFromRow(CalibrationValue, tmpCtrlWinClass, CalibrationList, CalibrationList_vect, newFormIndex, ApplicationName, "CalibrationValues")
 
@@ -869,7 +869,7 @@ Partial Module CalibrationTools
                 tmpCtrlWinClass.ID = auto
                 tmpCtrlWinClass.CtrlAggiornabile = True
 
-                XMLtoVARIABLE(CalibrationValue, tmpCtrlWinClass)
+                ReadPositionValues(CalibrationValue, tmpCtrlWinClass)
 
                 LoadDeviceFromRow(CalibrationValue, tmpCtrlWinClass, CalibrationList, CalibrationList_vect, newFormIndex, ApplicationName, "CalibrationValues")
 
@@ -908,7 +908,7 @@ Partial Module CalibrationTools
                 tmpCtrlWinClass.ID = auto
                 tmpCtrlWinClass.CtrlAggiornabile = True
 
-                XMLtoVARIABLE(CalibrationValue, tmpCtrlWinClass)
+                ReadPositionValues(CalibrationValue, tmpCtrlWinClass)
 
                 LoadDeviceFromRow(CalibrationValue, tmpCtrlWinClass, CalibrationList, CalibrationList_vect, newFormIndex, ApplicationName, "CalibrationValues")
 

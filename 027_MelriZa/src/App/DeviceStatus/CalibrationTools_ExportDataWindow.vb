@@ -705,7 +705,7 @@ Partial Module CalibrationTools
         ' The preview is written last, after the plain or encrypted file is already on disk.
         ' Moving this above the encryption step changes what gets encrypted.
         If Not (i_BitMap Is Nothing) Then
-            Save_Bitmap_to_XML(i_BitMap, l_XMLFilenameSTR)
+            SaveJpegImage(i_BitMap, l_XMLFilenameSTR)
         End If
     End Sub
 
