@@ -99,6 +99,8 @@ Public Module ECTConst
         ETH = 20
         FLASH = 21
         OPSTACK = 22
+        ''' <summary>A channel of the device's custom formulas, found by its index (StaticTableIndex).</summary>
+        CUSTOMFORMULAS_INDEX = 23
     End Enum
 
     ''' <summary>How a display control reads its channel.</summary>

@@ -51,7 +51,7 @@ Public Class frmDescriptorType
             Dim FoundElements As List(Of String)
             ' An empty result keeps every type of the category; otherwise only types whose
             ' upper-cased ID is in the result survive.
-            FoundElements = LoggerConn.GetCurrentDescriptorECU(MelriZaCommonModule.IsGridVisible, myLoggerConn(0).ECTCommObj, DeviceCatalog, DeviceName, MyDb, Categoria, Calibration1basedindex, needMenu)
+            FoundElements = AppContext.AppContext.DescriptorService.GetCurrentDescriptorECU(MelriZaCommonModule.IsGridVisible, AppContext.AppContext.Devices(0).ECTCommObj, DeviceCatalog, DeviceName, MyDb, Categoria, Calibration1basedindex, needMenu)
             ' rimuove dall'elenco tutti gli elementi che non matchano il general id
             If FoundElements.Count > 0 Then
                 ' Walk backwards so that RemoveAt does not shift the items still to be checked.

@@ -512,7 +512,7 @@ Namespace StripChart
                 ' Both the refresh and the fZmrxgv2bml flag are off before WaitForPendingWorker
                 ' runs. The flag's earlier value is restored only after the chart has been rebuilt
                 ' below.
-                StripChartTimer.wuRrda0kZSe = CShort(_windowIndex)
+                App.DeviceStatus.CalibrationTools.currentActivePageNO = _windowIndex
 
                 Dim InStripChartLoggingOld As Boolean = AppContext.AppContext.fZmrxgv2bml
                 AppContext.AppContext.fZmrxgv2bml = False
@@ -526,7 +526,7 @@ Namespace StripChart
                 ' put back.
                 AppContext.AppContext.Q8PrxqlCDJL = True
 
-                My.Forms.p8orCJlyuCq().ShowDialog(My.Forms.frmMDI)
+                My.Forms.FrmStripChartProp2.ShowDialog(My.Forms.frmMDI)
 
                 AppContext.AppContext.Q8PrxqlCDJL = _modifica_ammessa
 
@@ -2103,6 +2103,17 @@ Namespace StripChart
 
             End Sub
 
+            ''' <summary>The time axis shows the last interval of the window up to elapsedSeconds since the strip charts started.</summary>
+            Public Sub UpdateTimeAxis(ByVal elapsedSeconds As Double)
+                Dim interval As Double = MelriZaCommonModule.FormStates(_windowIndex).ChartSecondInterval
+                ChartControl.Charts(0).Axis(StandardAxis.PrimaryX).View = New NRangeAxisView(New NRange1DD(elapsedSeconds - interval, elapsedSeconds), True, True)
+            End Sub
+
+            ''' <summary>Legend mode 0 shows the chart without its legend; any other mode shows it.</summary>
+            Public Sub SetLegendMode(ByVal mode As Integer)
+                If _legend IsNot Nothing Then _legend.Visible = (mode <> 0)
+            End Sub
+
             Public Sub EmptyHook()
 
             End Sub
@@ -2384,7 +2395,7 @@ Namespace StripChart
                 ' Obtain the value model coordinate
                 Dim modelValue As New NVector3DF()
 
-                modelValue = _chart.Axis(StandardAxis.PrimaryX).TransformScaleToModel(CDbl(value1))
+                modelValue.X = CSng(_chart.Axis(StandardAxis.PrimaryX).TransformScaleToModel(False, CDbl(value1)))
 
                 ' Transform the value model coordinate to a client coordinate.
                 Dim clientPoint As New NVector3DF()

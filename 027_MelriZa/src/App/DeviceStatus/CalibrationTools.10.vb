@@ -314,7 +314,7 @@ Namespace App.DeviceStatus
                                         ' The tab is switched only when the page has a name and it
                                         ' differs from the current page.
                                         If ActiveWindowProvider.GetActivePageKey() <> ItemControllers(currentActivePageNO).PageKey And ItemControllers(currentActivePageNO).PageKey <> "" Then
-                                            AppContext.AppContext.MainForm.PagesTabStrip.SelectedTab = AppContext.AppContext.MainForm.PagesTabStrip.GetItem(ItemControllers(currentActivePageNO).PageKey)
+                                            AppContext.AppContext.MainForm.PagesTabStrip.SelectedTab = AppContext.AppContext.MainForm.PagesTabStrip.Tabs(ItemControllers(currentActivePageNO).PageKey)
                                         End If
 
                                         ActivateWindowByIndex = True

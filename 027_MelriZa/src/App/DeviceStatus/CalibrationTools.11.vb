@@ -45,7 +45,7 @@ Partial Module CalibrationTools
                                     If MelriZaCommonModule.FormStates(k.windowindex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, devicename, AppContext.AppContext.DeviceCatalog) = True Then
                                         Dim misbasepuro As String = ""
                                         Dim DeviceIsEncrypted As Boolean = False
-                                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).PelveDex, ClientHelpers.ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, DeviceIsEncrypted, True, True, MelriZaCommonModule.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, k.DbMisCompleto_get, misbasepuro)
+                                        DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, DeviceIsEncrypted, True, True, MelriZaCommonModule.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, k.DbMisCompleto_get, misbasepuro)
                                         ' Store the base name before the DevIDVAR lookup and
                                         ' FormatVectorValues below, which read it back through
                                         ' DbMisBasePuro_get.
@@ -57,7 +57,7 @@ Partial Module CalibrationTools
                                         Dim TabCh As DataTable = MelriZaCommonModule.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels")
                                         ' Keep this call before the DeviceInformation table is
                                         ' read from the same dataset.
-                                        CreadeviceInformationDaTabCanInfo(MelriZaCommonModule.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppContext.AppContext.Devices(0).PelveDex.DevIDVAR(k.DbMisBasePuro_get).ElfOriented)
+                                        CreadeviceInformationDaTabCanInfo(MelriZaCommonModule.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(k.DbMisBasePuro_get).ElfOriented)
                                         Dim ReportStructure As String = ""
                                         Dim DeviceDescription As String = ""
                                         Dim TabDevInfo As DataTable = MelriZaCommonModule.FormStates(k.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("DeviceInformation")
