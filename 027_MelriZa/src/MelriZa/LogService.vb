@@ -227,9 +227,9 @@ Public Module LogService
         RefreshLogIndicators()
     End Sub
 
+    ''' <summary>The toolbar's F3 button: starts or stops the general log, as the F3 key does.</summary>
     Public Sub ClickButtonStop()
-        StopRecording()
-        RefreshLogIndicators()
+        ToggleLog()
     End Sub
 
     Public Sub WriteSingleRowCommand()
