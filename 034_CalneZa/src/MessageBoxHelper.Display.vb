@@ -55,6 +55,37 @@ Partial Public Module MessageModule
             End Select
         End Function
 
+        ''' <summary>True when value lies between low and high, both included.</summary>
+        Public Shared Function IsBetween(ByVal low As Double, ByVal value As Double, ByVal high As Double) As Boolean
+            Return value >= low AndAlso value <= high
+        End Function
+
+        ''' <summary>A date or number written with a Format pattern ("MMM/dd/yyyy", "HH:mm:ss").</summary>
+        Public Shared Function FormatValue(ByVal value As Object, ByVal pattern As String) As String
+            Return Format(value, pattern)
+        End Function
+
+        ''' <summary>True when the two fonts have the same name, size and style.</summary>
+        Public Shared Function Font_Is_Identical(ByVal a As Font, ByVal b As Font) As Boolean
+            If a Is Nothing OrElse b Is Nothing Then Return a Is b
+            Return a.Name = b.Name AndAlso a.Size = b.Size AndAlso a.Style = b.Style
+        End Function
+
+        ''' <summary>
+        ''' A typed search text as a Like pattern: the Like specials [ and # are taken literally, and
+        ''' a text without * or ? matches anywhere in the value.
+        ''' </summary>
+        Public Shared Function ToLikePattern(ByVal text As String) As String
+            Dim pattern As String = text.Replace("[", "[[]").Replace("#", "[#]")
+            If pattern.IndexOfAny(New Char() {"*"c, "?"c}) < 0 Then pattern = "*" & pattern & "*"
+            Return pattern
+        End Function
+
+        ''' <summary>The size of a text drawn in a font on a surface.</summary>
+        Public Shared Function MeasureTextSize(ByVal surface As Graphics, ByVal text As String, ByVal font As Font) As SizeF
+            Return surface.MeasureString(text, font)
+        End Function
+
     End Class
 
 End Module

@@ -37,7 +37,7 @@ Partial Friend Class DisplayController
 
         ' This runs before the Channels and CalibrationScalings tables are read below, and it is
         ' given this control's measure name.
-        Call FormStates(ActiveWindowIndex).setCurrentDtb(CurrentDbPath, CurrentDbFile, ctrl.DbMisCompleto_get(), DeviceCatalog)
+        Call FormStates(ActiveWindowIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, ctrl.DbMisCompleto_get(), DeviceCatalog)
 
 
         ' nel caso sia misto esterno/interno in database metto condizione canceilabile se trovo corrispondenza
@@ -556,7 +556,7 @@ Partial Friend Class DisplayController
                                 ctrl.LarghezzaTesto1 = 0
                                 ctrl.LarghezzaTesto2 = 0
                                 ctrl.LarghezzaTestoV = 0
-                                Call RefreshControl(False, ctrl, -1, False, True, True)
+                                Call LayoutDisplayControl(False, ctrl, -1, False, True, True)
                                 ' This only ever sets the flag to True and never clears it, so the
                                 ' caller must reset it before the call. The flag is raised only
                                 ' for a selected control whose title actually changed.
@@ -569,7 +569,7 @@ Partial Friend Class DisplayController
                                 ctrl.LarghezzaTesto1 = 0
                                 ctrl.LarghezzaTesto2 = 0
                                 ctrl.LarghezzaTestoV = 0
-                                Call RefreshControl(False, ctrl, -1, False, True, True)
+                                Call LayoutDisplayControl(False, ctrl, -1, False, True, True)
                                 If ctrl.Selected Then richiedeAggiornamento = True
                             End If
                         Case ECTConst.AddressType.FloatingIndirizzoFactoryName
@@ -581,7 +581,7 @@ Partial Friend Class DisplayController
                                 ctrl.LarghezzaTesto1 = 0
                                 ctrl.LarghezzaTesto2 = 0
                                 ctrl.LarghezzaTestoV = 0
-                                Call RefreshControl(False, ctrl, -1, False, True, True)
+                                Call LayoutDisplayControl(False, ctrl, -1, False, True, True)
                                 If ctrl.Selected Then richiedeAggiornamento = True
                             End If
                     End Select

@@ -36,8 +36,8 @@ Public Class Controllo_SliderDouble
         Dim MyTempValIngegneristico As Double
         Dim MyTempValLongdoubleBin As Double
 
-        MyMinSD = contro.CustomLimMinimumIng
-        MyMaxSD = contro.CustomLimMaximumIng
+        MyMinSD = contro.Custom_TEXTCONTROL_LimMinimum_ING_scaled
+        MyMaxSD = contro.Custom_TEXTCONTROL_LimMaximum_ING_scaled
 
         ' Custom limits are clamped inside the database limits, so a wider custom range never
         ' reaches the slider.
@@ -224,7 +224,7 @@ Public Class Controllo_SliderDouble
     Private Sub TheSlider_ValueChanging(ByVal sender As Object, ByVal e As DevComponents.DotNetBar.CancelIntValueEventArgs) Handles MySlider.ValueChanging
         ' The guard is off from construction until the first SetSlidingFreedomValueDouble.
         If SliderPNEpermetted Then
-            Dim MyPercent As Double = 100 / TrackBarAC.LargeChangePercent
+            Dim MyPercent As Double = 100 / App.DeviceStatus.CalibrationTools.FindControlByKey(ControlKey, False).SliderMaximumPercentageChange
             ' For example, with LargeChangePercent 10, MyPercent is 10 and a range of 1000 allows
             ' jumps of up to 100.
             Dim jump As Integer = (MySlider.Maximum - MySlider.Minimum) / MyPercent

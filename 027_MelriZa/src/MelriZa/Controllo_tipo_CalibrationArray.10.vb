@@ -82,7 +82,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         conta_rig = 0
         cont_righe = GetRowCount()
         For c = 1 To cont_righe
-            If IsRowSelectable(c) = True Then
+            If IsRowVisible(c) = True Then
                 conta_rig = conta_rig + 1
             End If
         Next
@@ -581,7 +581,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         currecoId = 22
         AddToolbarButton("CalibrationArrayControl", currecoId, index, "")
         'separatore modifiche
-        Dim newstripseparator As New Windows.Forms.ToolStripSeparator
+        Dim newstripseparator As New System.Windows.Forms.ToolStripSeparator
         ToolStripVettore.Items.Add(newstripseparator)
         index = ToolStripVettore.Items.Count - 1
         ToolStripVettore.Items(index).Name = "SEPARATOREMODIFICHE"
@@ -619,11 +619,11 @@ Partial Public Class Controllo_tipo_CalibrationArray
         Dim SuperTooltip1 As New SuperTooltipInfo
         SuperTooltip1.Color = eTooltipColor.System
         SuperTooltip1.BodyText = AppContext.AppContext.LoadPhrase("ToolTip", "ALIGN_VERTICALLY_3D_CHART", Nothing)
-        Me.GetSuperTooltip().SetSuperTooltip(Me.ButtonALV, SuperTooltip1)
+        Me.SuperTooltip.SetSuperTooltip(Me.ButtonALV, SuperTooltip1)
         Dim SuperTooltip2 As New SuperTooltipInfo
         SuperTooltip2.Color = eTooltipColor.System
         SuperTooltip2.BodyText = AppContext.AppContext.LoadPhrase("ToolTip", "ALIGN_HORIZONTALLY_3D_CHART", Nothing)
-        Me.GetSuperTooltip().SetSuperTooltip(Me.ButtonALH, SuperTooltip2)
+        Me.SuperTooltip.SetSuperTooltip(Me.ButtonALH, SuperTooltip2)
 
     End Sub
 #End Region

@@ -218,7 +218,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 Me, _
                 mObjectDescriptor, _
                 AppContext.AppContext.LanguageData, _
-                AppContext.AppContext.UserControlDialogKey, _
+                AppContext.AppContext.LanguageData, _
                 MelriZaCommonModule.OperatorName, _
                 MelriZaCommonModule.ThresholdLevel, _
                 mArrayContent, _
@@ -237,7 +237,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             )
 
             If AppContext.AppContext.GridFilterService.Grid_key_filter( _
-                AppContext.AppContext.Codici, _
+                AppContext.AppContext.MainForm, _
                 IsDirty, _
                 7, _
                 local_i, local_j, _
@@ -506,25 +506,25 @@ Partial Public Class Controllo_tipo_CalibrationArray
         selectedItem = MenuStrip2d.Items("BUTTON16")
         If DSCM_Module.isSel(selectedItem) Then
             selectedItem = MenuStrip2d.Items("BUTTON16")
-            ToolbarCommands.ToolbarItemCommands.ExecuteItem(selectedItem)
+            HandleMenuButton(selectedItem.Name)
             Exit Sub
         End If
         selectedItem = MenuStrip2d.Items("BUTTON17")
         If DSCM_Module.isSel(selectedItem) Then
             selectedItem = MenuStrip2d.Items("BUTTON16")
-            ToolbarCommands.ToolbarItemCommands.ExecuteItem(selectedItem)
+            HandleMenuButton(selectedItem.Name)
             Exit Sub
         End If
         selectedItem = MenuStrip2d.Items("BUTTON18")
         If DSCM_Module.isSel(selectedItem) Then
             selectedItem = MenuStrip2d.Items("BUTTON18")
-            ToolbarCommands.ToolbarItemCommands.ExecuteItem(selectedItem)
+            HandleMenuButton(selectedItem.Name)
             Exit Sub
         End If
         selectedItem = MenuStrip2d.Items("BUTTON19")
         If DSCM_Module.isSel(selectedItem) Then
             selectedItem = MenuStrip2d.Items("BUTTON18")
-            ToolbarCommands.ToolbarItemCommands.ExecuteItem(selectedItem)
+            HandleMenuButton(selectedItem.Name)
             Exit Sub
         End If
     End Sub

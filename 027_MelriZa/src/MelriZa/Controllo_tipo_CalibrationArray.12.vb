@@ -331,7 +331,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             Else
                 baricentro_bp_descrizione_grafico = FormStates(_currentIndex).CalibrationArrayElementBp2DataRow(FormStates(_currentIndex).CalibrationArrayElementBp2Prefix & "Label")
             End If
-            StripGrafico.Labels(1).Text = Global.AppContext.AppContext.NOMEDB_ret_TIPODESC_FROM_DESCRIP_COSTANTE("CalibrationArrayControl", "WORKINGPOINT", Nothing) & " " & baricentro_bp_descrizione_grafico & " " & "=" & " " & NUM_to_STRINGA_decimali_significativi(target_by_isp, 3, ".")
+            StripGrafico.Labels(1).Text = Global.AppContext.AppContext.LoadPhrase("CalibrationArrayControl", "WORKINGPOINT", Nothing) & " " & baricentro_bp_descrizione_grafico & " " & "=" & " " & NUM_to_STRINGA_decimali_significativi(target_by_isp, 3, ".")
             CType(StripGrafico.Labels(1), Nevron.Chart.NContentPanel).Visible = True
             With StripGrafico.Charts(0)
                 ' The marker moves only if the X axis already has a constant line.

@@ -186,9 +186,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
             Dim tmp_limitsverifica As TalvaLor.ECTLimitsClass
             ' Only the first communication device is used.
-            tmp_limitsverifica = New TalvaLor.ECTLimitsClass(AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.CommPortEnable, AppContext.AppContext.NoDBConn, AppContext.AppContext.MainFmt, AppContext.AppContext.MainExc, MelriZaCommonModule.OperatorName)
+            tmp_limitsverifica = New TalvaLor.ECTLimitsClass(AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.GridFilterService, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName)
 
-            If tmp_limitsverifica.Leggi_limiti_on_line(CType(AppContext.AppContext.FORM_CALIBRATION_READ, Form).Text, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), ownerform, AppContext.AppContext.NoDBConn, AppContext.AppContext.SystemSN, contro.DbMisCompleto_get(), MelriZaCommonModule.FormStates(_currentIndex).Base.Descriptor.Trim(), MelriZaCommonModule.FormStates(_currentIndex).Base.DescriptorCategory, _calibrationValues) Then
+            If tmp_limitsverifica.Leggi_limiti_on_line(CType(AppContext.AppContext.MainForm, Form).Text, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), ownerform, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, contro.DbMisCompleto_get(), MelriZaCommonModule.FormStates(_currentIndex).Base.Descriptor.Trim(), MelriZaCommonModule.FormStates(_currentIndex).Base.DescriptorCategory, _calibrationValues) Then
 
                 'attenzione possono essere presenti limiti dovuti a scambio di dra fater, per cui coi limiti che si leggono qui potrebbero esserci delle differenze con 
                 'quelli letti in precedenza al momento del caricamento iniziale

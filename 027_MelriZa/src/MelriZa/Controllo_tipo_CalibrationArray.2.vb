@@ -629,7 +629,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                         SetAnimationVisible(True)
                         SetAnimationRequested(animation_requested)
 
-                        If FormStates(_currentIndex).setCurrentDtb(AppContext.AppContext.DeviceDataset, AppContext.AppContext.NoIdentity, FormStates(_currentIndex).Base.DeviceCompleFileName_full, AppContext.AppContext.DeviceCatalog) Then
+                        If FormStates(_currentIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, FormStates(_currentIndex).Base.DeviceCompleFileName_full, AppContext.AppContext.DeviceCatalog) Then
                             FormStates(_currentIndex).ReferenceChannel_BP1.InitAsChannel(Wk, FormStates(_currentIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(FormStates(_currentIndex).update_controllo_da_vettore_DbDeviceDiverso.FullPathDatabaseName), FormStates(_currentIndex).Base.ElfOriented, IsGridVisible)
 
                             FormStates(_currentIndex).ReferenceChannel_BP2.InitAsChannel(reference_baskup, FormStates(_currentIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(FormStates(_currentIndex).update_controllo_da_vettore_DbDeviceDiverso.FullPathDatabaseName), FormStates(_currentIndex).Base.ElfOriented, IsGridVisible)
@@ -651,7 +651,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                         SetAnimationRequested(animation_requested)
 
                         FormStates(_currentIndex).ReferenceChannel_BP1 = New OnTheFlyChannel(AppContext.AppContext.Devices(0).ECTCommObj)
-                        If FormStates(_currentIndex).setCurrentDtb(AppContext.AppContext.DeviceDataset, AppContext.AppContext.NoIdentity, FormStates(_currentIndex).Base.DeviceCompleFileName_full, AppContext.AppContext.DeviceCatalog) Then
+                        If FormStates(_currentIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, FormStates(_currentIndex).Base.DeviceCompleFileName_full, AppContext.AppContext.DeviceCatalog) Then
                             FormStates(_currentIndex).ReferenceChannel_BP1.InitAsChannel(Wk, FormStates(_currentIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(FormStates(_currentIndex).update_controllo_da_vettore_DbDeviceDiverso.FullPathDatabaseName), FormStates(_currentIndex).Base.ElfOriented, IsGridVisible)
 
                             FormStates(_currentIndex).ReferenceChannel_BP2 = Nothing

@@ -270,7 +270,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                     'ma è una bp del vettore
                     'UPGRADESCALEADDING
                     If (k = GetColumnCount2()) Then
-                        MinMaxIngCalcolato(Scca, MessageBoxHelper.GetBPUsedSize(SplitDataRow), 0, SplitDataRow.Item("Signed"), CByte(SplitDataRow.Item("ELFVarType")) = 3, valoremin, valoremax, min_max_VariableMinValue, min_max_VariableMaxValue)
+                        MinMaxIngCalcolato(Scca, MessageBoxHelper.GetDataSize(SplitDataRow), 0, SplitDataRow.Item("Signed"), CByte(SplitDataRow.Item("ELFVarType")) = 3, valoremin, valoremax, min_max_VariableMinValue, min_max_VariableMaxValue)
                         valore_da_visualizzare = valoremin
                     Else
                         GetScaledCellValues(0, k - 1, valoremin, valoremax, min_max_VariableMinValue, min_max_VariableMaxValue)
@@ -294,7 +294,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                     If (k = 0) Then
                         'lo scaling è quello della bp 2
                         If i = GetRowCount2() Then
-                            MinMaxIngCalcolato(Scca, MessageBoxHelper.GetBPUsedSize(SplitDataRow), 0, SplitDataRow.Item("Signed"), CByte(SplitDataRow.Item("ELFVarType")) = 3, valoremin, valoremax, min_max_VariableMinValue, min_max_VariableMaxValue)
+                            MinMaxIngCalcolato(Scca, MessageBoxHelper.GetDataSize(SplitDataRow), 0, SplitDataRow.Item("Signed"), CByte(SplitDataRow.Item("ELFVarType")) = 3, valoremin, valoremax, min_max_VariableMinValue, min_max_VariableMaxValue)
                             valore_da_visualizzare = valoremin
                         Else
                             GetScaledCellValues(i - 1, k, valoremin, valoremax, min_max_VariableMinValue, min_max_VariableMaxValue)

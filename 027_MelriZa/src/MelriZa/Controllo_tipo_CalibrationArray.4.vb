@@ -156,10 +156,10 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
 
         VettoreBin = CType(VETTORE_VISUALIZZATO.Vettore_visualizzato(0, Riga, Colonna), ULong)
-        Value = ElementScalingObject.Bintoing_X(VettoreBin, DBTable_Colonna_Tipo(ElementDataRow), CBool(ElementDataRow("Signed")))
+        Value = ElementScalingObject.Bintoing_X(VettoreBin, DialogService.MessageBoxHelper.GetDataSize(ElementDataRow), CBool(ElementDataRow("Signed")))
 
         qwe = CType(VETTORE_VISUALIZZATO.Vettore_default(0, Riga, Colonna), ULong)
-        [Default] = ElementScalingObject.Bintoing_X(qwe, DBTable_Colonna_Tipo(ElementDataRow), CBool(ElementDataRow("Signed")))
+        [Default] = ElementScalingObject.Bintoing_X(qwe, DialogService.MessageBoxHelper.GetDataSize(ElementDataRow), CBool(ElementDataRow("Signed")))
 
         ValueBin = VettoreBin
         DefaultBin = qwe
@@ -187,7 +187,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         If conv Is Nothing Then Exit Sub
 
         VettoreBinario = CType(VETTORE_VISUALIZZATO.Vettore_visualizzato(0, Riga, Colonna), ULong)
-        OutputWord = conv.Bintoing_X(VettoreBinario, DBTable_Colonna_Tipo(ElementDataRow), CBool(ElementDataRow("Signed")))
+        OutputWord = conv.Bintoing_X(VettoreBinario, DialogService.MessageBoxHelper.GetDataSize(ElementDataRow), CBool(ElementDataRow("Signed")))
 
         ' The converted value is written only while the grid is visible, unless force is set.
         If IsGridVisible() Or force Then UpdateCalibrationCell(Riga, Colonna, OutputWord)
@@ -315,7 +315,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             ReDim Buffer_totale(geh)
 
             For Loop1 = 1 To CInt(Int(CDbl(geh) / CDbl(BloccoLettura)))
-                OK = objects_A(0).ECTCommObj.SCO_Download_All_From_ECU_Memory_To_Base1_Buffer(isRAM, fl, add, BloccoLettura, Buffer_parziale) = 1
+                OK = AppContext.AppContext.Devices(0).ECTCommObj.SCO_Download_All_From_ECU_Memory_To_Base1_Buffer(isRAM, fl, add, BloccoLettura, Buffer_parziale) = 1
                 If OK = False Then GoTo Fine
 
                 EndOffset = UBound(Buffer_parziale)
@@ -335,7 +335,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             Next
 
             If Residuo > 0 Then
-                OK = objects_A(0).ECTCommObj.SCO_Download_All_From_ECU_Memory_To_Base1_Buffer(isRAM, fl, add, Residuo, Buffer_parziale) = 1
+                OK = AppContext.AppContext.Devices(0).ECTCommObj.SCO_Download_All_From_ECU_Memory_To_Base1_Buffer(isRAM, fl, add, Residuo, Buffer_parziale) = 1
                 If OK = False Then GoTo Fine
 
                 EndOffset = UBound(Buffer_parziale)
@@ -404,12 +404,12 @@ Fine:
                     "BUTTON24", _
                     "BUTTON21"
 
-                    UncheckMenuItem(ToolStripVettore.Items(Name))
+                    DSCM_Module.desel01(ToolStripVettore.Items(Name))
                 Case Else
-                    If IsMenuItemChecked(ToolStripVettore.Items(Name)) = True Then
-                        UncheckMenuItem(ToolStripVettore.Items(Name))
+                    If DSCM_Module.isSel(ToolStripVettore.Items(Name)) = True Then
+                        DSCM_Module.desel01(ToolStripVettore.Items(Name))
                     Else
-                        CheckMenuItem(ToolStripVettore.Items(Name))
+                        DSCM_Module.sel01(ToolStripVettore.Items(Name))
                     End If
             End Select
 
@@ -425,7 +425,7 @@ Fine:
                     "BUTTON24", _
                     "BUTTON21"
 
-                    CheckMenuItem(ToolStripVettore.Items(Name))
+                    DSCM_Module.sel01(ToolStripVettore.Items(Name))
                 Case Else
             End Select
 
@@ -463,13 +463,13 @@ Fine:
                     "BUTTON19", _
                     "BUTTON32"
 
-                UncheckMenuItem(MenuStrip2d.Items(Name))
+                DSCM_Module.desel01(MenuStrip2d.Items(Name))
             Case Else
 
-                If IsMenuItemChecked(MenuStrip2d.Items(Name)) = True Then
-                    UncheckMenuItem(MenuStrip2d.Items(Name))
+                If DSCM_Module.isSel(MenuStrip2d.Items(Name)) = True Then
+                    DSCM_Module.desel01(MenuStrip2d.Items(Name))
                 Else
-                    CheckMenuItem(MenuStrip2d.Items(Name))
+                    DSCM_Module.sel01(MenuStrip2d.Items(Name))
                 End If
         End Select
 
@@ -482,7 +482,7 @@ Fine:
                     "BUTTON19", _
                     "BUTTON32"
 
-                CheckMenuItem(MenuStrip2d.Items(Name))
+                DSCM_Module.sel01(MenuStrip2d.Items(Name))
         End Select
     End Sub
 

@@ -561,7 +561,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             With Grid_New
                 ' Column headers take colours at (0, 0, col) with col 1-based, and row headers at
                 ' (0, row, 0).
-                Grid_New.Columns(col - 1).HeaderCell.Style.BackColor = miov.get_Vettore_colori(0, 0, col)
+                Grid_New.Columns(col - 1).HeaderCell.Style.BackColor = miov.Vettore_colori(0, 0, col)
 
             End With
         Next
@@ -570,7 +570,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         Last_row = GetRowCount()
         For row As Integer = 1 To Last_row
             With Grid_New
-                Grid_New.Rows(row - 1).HeaderCell.Style.BackColor = miov.get_Vettore_colori(0, row, 0)
+                Grid_New.Rows(row - 1).HeaderCell.Style.BackColor = miov.Vettore_colori(0, row, 0)
             End With
         Next
 

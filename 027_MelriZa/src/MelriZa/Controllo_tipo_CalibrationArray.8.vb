@@ -76,21 +76,21 @@ Partial Public Class Controllo_tipo_CalibrationArray
             Else
                 ' With no upper neighbour, the range ends at the largest raw value for the size
                 ' returned by T34rLM7ZOoM.
-                BoundingBoxValueX2Y2 = MAXBYTEWORD(DialogService.MessageBoxHelper.T34rLM7ZOoM(ElementValuesDataRow))
+                BoundingBoxValueX2Y2 = MAXBYTEWORD(DialogService.MessageBoxHelper.GetDataSize(ElementValuesDataRow))
             End If
 
-            If DialogService.MessageBoxHelper.T34rLM7ZOoM(ElementValuesDataRow) = 1 Then
+            If DialogService.MessageBoxHelper.GetDataSize(ElementValuesDataRow) = 1 Then
                 ' Going through a Byte variable makes Bintoing_X use its Byte overload for
                 ' one-byte elements.
                 Byte0TypeElementValues = BoundingBoxValueX1Y1
-                ValoreMinimo = ScaleConverter1.Bintoing_X(Byte0TypeElementValues, DialogService.MessageBoxHelper.T34rLM7ZOoM(ElementValuesDataRow), ElementValuesDataRow("Signed"))
+                ValoreMinimo = ScaleConverter1.Bintoing_X(Byte0TypeElementValues, DialogService.MessageBoxHelper.GetDataSize(ElementValuesDataRow), ElementValuesDataRow("Signed"))
                 Byte0TypeElementValues = BoundingBoxValueX2Y2
-                ValoreMassimo = ScaleConverter1.Bintoing_X(Byte0TypeElementValues, DialogService.MessageBoxHelper.T34rLM7ZOoM(ElementValuesDataRow), ElementValuesDataRow("Signed"))
+                ValoreMassimo = ScaleConverter1.Bintoing_X(Byte0TypeElementValues, DialogService.MessageBoxHelper.GetDataSize(ElementValuesDataRow), ElementValuesDataRow("Signed"))
             Else
                 ElementValue = BoundingBoxValueX1Y1
-                ValoreMinimo = ScaleConverter1.Bintoing_X(ElementValue, DialogService.MessageBoxHelper.T34rLM7ZOoM(ElementValuesDataRow), ElementValuesDataRow("Signed"))
+                ValoreMinimo = ScaleConverter1.Bintoing_X(ElementValue, DialogService.MessageBoxHelper.GetDataSize(ElementValuesDataRow), ElementValuesDataRow("Signed"))
                 ElementValue = BoundingBoxValueX2Y2
-                ValoreMassimo = ScaleConverter1.Bintoing_X(ElementValue, DialogService.MessageBoxHelper.T34rLM7ZOoM(ElementValuesDataRow), ElementValuesDataRow("Signed"))
+                ValoreMassimo = ScaleConverter1.Bintoing_X(ElementValue, DialogService.MessageBoxHelper.GetDataSize(ElementValuesDataRow), ElementValuesDataRow("Signed"))
             End If
         End With
 

@@ -59,7 +59,7 @@ Partial Class Controllo_tipo_CalibrationArray
         Me.vettore2 = New System.Windows.Forms.Label()
         Me.DataGridViewTextBoxColumn1 = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.DataGridViewTextBoxColumn2 = New System.Windows.Forms.DataGridViewTextBoxColumn()
-        Me.SetSuperTooltip2(New DevComponents.DotNetBar.SuperTooltip())
+        Me.SuperTooltip = New DevComponents.DotNetBar.SuperTooltip()
         Me.CalibrationArrayLayout.SuspendLayout()
         Me.GroupBoxPrincipaleArrayCalibrazione.SuspendLayout()
         Me.LayOutVettore.SuspendLayout()
@@ -766,8 +766,8 @@ Partial Class Controllo_tipo_CalibrationArray
         '
         'SuperTooltip
         '
-        Me.GetSuperTooltip().DefaultTooltipSettings = New DevComponents.DotNetBar.SuperTooltipInfo("", "", "", Nothing, Nothing, DevComponents.DotNetBar.eTooltipColor.System)
-        Me.GetSuperTooltip().LicenseKey = "F962CEC7-CD8F-4911-A9E9-CAB39962FC1F"
+        Me.SuperTooltip.DefaultTooltipSettings = New DevComponents.DotNetBar.SuperTooltipInfo("", "", "", Nothing, Nothing, DevComponents.DotNetBar.eTooltipColor.System)
+        Me.SuperTooltip.LicenseKey = "F962CEC7-CD8F-4911-A9E9-CAB39962FC1F"
         '
         'Controllo_tipo_CalibrationArray
         '

@@ -62,7 +62,7 @@ Public Class DisplayFormStateClass
             Dim I_DeviceIsEncrypted As Boolean
             ' On failure the method returns False. FullPathDatabaseName and DeviceIsEncrypted keep
             ' their earlier values, but Dataset is already the new instance.
-            If ECTDevicesXMLClassObj.MyReadXML_device_MACRO(ownerform, MyRemotableInterface, DorroLio.EvmeLor.AlterDeviceEnum.AVOID_COMM_OPENING_DlgSet_CONTINUE, _
+            If ECTDevicesXMLClassObj.MyReadXML_device_MACRO(ownerform, MyRemotableInterface, DorroLio.EvmeLor.AlterDeviceEnum.DoNotAlterDevice, _
                                                             update_controllo_da_vettore_DbDeviceDiverso.Dataset, ECTDevicesXMLClassObj.Xmlforce(ECTDevicesXMLClassObj.GetDevice_MainDevice_CompleteFormFullPath_FromUnknown(FullPathDeviceName)), I_DevaddrChangeStyle, 0, False, False, 0, 0, True, I_DeviceIsEncrypted, False, False) Then
                 ' The stored name is the resolved Xmlforce form, not the argument, so later
                 ' comparisons use that resolved form.
@@ -182,6 +182,7 @@ Public Class DisplayFormStateClass
     Enum DISPLAYFORMMODE As Byte
         MODALITA_COMUNICAZIONE_DISPLAY = 0
         MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART = 1
+        MODALITA_COMUNICAZIONE_CONFIGURAZIONE_STAZIONE = 2
         MODALITA_COMUNICAZIONE_CALIBRAZIONE = 3
         MODALITA_COMUNICAZIONE_INDEFINITA = 10
     End Enum

@@ -67,7 +67,7 @@ Namespace MelriZa
               Select Case Riga
                 Case 4, 6
                 Case Else
-                  FormController.AbilitaMetodo1a8(Riga) = False
+                  FormController.OptionFlags(Riga) = False
                   Me.Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
               End Select
 
@@ -130,7 +130,7 @@ Namespace MelriZa
     End Sub
 
     Public Sub RegolaVisibilityCampiCustomInBaseAPropertyAlignToDB()
-      If MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).GetTipoIndicatore() = 1 Then
+      If MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).CountSelected() = 1 Then
         Me._mainGrid.Rows(10).Visible = Not FormController.ActiveControl.AlignToDB
         Me._mainGrid.Rows(8).Visible = (Not FormController.ActiveControl.AlignToDB) And (FormController.ActiveControl.CustomFormat <> "T")
       Else
@@ -181,7 +181,7 @@ Namespace MenuHelpers
       Dim OutMenuItem_str As String = ""
       Dim menuDefinition_str As String = ""
       menuDefinition_str = "L" & Trim(Str(MelriZaCommonModule.ThresholdLevel))
-      OutMenuItem_str = CalneZa.EvneZa.GetMenuItem(AppContext.AppContext.wizard_MenuxmlFILE, wizard_MenuDefinition_str, menuDefinition_str, parametri_str, "", Nothing, False)
+      OutMenuItem_str = CalneZa.EvneZa.GetMenuItem(AppContext.AppContext.LanguageData, wizard_MenuDefinition_str, menuDefinition_str, parametri_str, "", Nothing, False)
       Return OutMenuItem_str
     End Function
 

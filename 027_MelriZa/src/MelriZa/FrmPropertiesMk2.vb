@@ -51,7 +51,7 @@ Partial Public Class frmProperties
         If FormController.ActiveControl IsNot Nothing Then
             ' The custom title is used only when the controller status is 1; otherwise the title
             ' is just the key and address followed by ":  ".
-            If MelriZaCommonModule.ItemControllers(FormController.ActiveControl.windowindex).GetStatusEnabled() = 1 Then
+            If MelriZaCommonModule.ItemControllers(FormController.ActiveControl.windowindex).CountSelected() = 1 Then
 
                 title = FormController.ActiveControl.CustomTitle
             End If
@@ -66,7 +66,7 @@ Partial Public Class frmProperties
                 ' If the index is past the end of nomeapparato, frmtitle stays empty and the
                 ' window text is cleared below.
                 If MelriZaCommonModule.nomeapparato.Length > CalibrationTools.GetActiveWindowIndex() Then
-                    frmtitle = MelriZaCommonModule.ItemControllers(CalibrationTools.GetActiveWindowIndex()).GetKeyAndNonModbusAddress() & ":  " & title
+                    frmtitle = MelriZaCommonModule.nomeapparato(CalibrationTools.GetActiveWindowIndex()) & ":  " & title
                 End If
 
             Else
@@ -305,11 +305,11 @@ Partial Public Class frmProperties
         Dim ss_tp As Controllo_tipo_potenziometro
         Dim t As Boolean
         ss_tp = MelriZaCommonModule.ItemControllers(cIndex).FindPotentiometer(controLocale.MyKeyInCollection, t)
-        MelriZaCommonModule.ItemControllers(controLocale.windowindex).ResetCalibrationTables()
+        MelriZaCommonModule.FormStates(controLocale.windowindex).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
         ' The loaded flag is cleared after the reset and before the reload, so a True left from an
         ' earlier load cannot carry over into this one.
         ss_tp.tabellaCollegatacaricataCorrettamente = False
-        CalibrationTableTools.LoadCalibrationTable(testmode, controLocale, 1100, True, False)
+        CalibrationTableTools.UpdatePotentiometerTable(testmode, controLocale, 1100, True, False)
         '*****Correction Type******
         If EnabledRow(tGriDDBs, 13) Then
             ' A negative correction type selects item 0; a non-negative value is used directly as

@@ -44,7 +44,7 @@ Public Class FrmStripChartProp2
         CanLoad = False
 
         ' Carica le lingue
-        Call CalneZa.EvneZa.Carico_lingua_form(AppContext.LinguaInEsecuzione, MelriZaCommonModule.OperatorName, Me, Me.Name, False)
+        Call CalneZa.EvneZa.Carico_lingua_form(AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, Me, Me.Name, False)
 
         AddMeasure.Text = AppContext.LoadPhrase("frmWinEditor", "WINEDITOR_POPUP_MEASURE", Nothing)
         AddMemoryAddress.Text = AppContext.LoadPhrase("frmWinEditor", "WINEDITOR_POPUP_MEMORYADDRESS", Nothing)
@@ -302,10 +302,10 @@ Public Class FrmStripChartProp2
         ColoreCMD.SolidColorOnly = True
         ' gSilent is set for the length of the modal colour dialog and then restored to its
         ' earlier value, not to False.
-        Dim S As Boolean = AppContext.gSilent
-        AppContext.gSilent = True
+        Dim S As Boolean = AppContext.IsModalOpen
+        AppContext.IsModalOpen = True
         ColoreCMD.ShowDialog(frmMDI)
-        AppContext.gSilent = S
+        AppContext.IsModalOpen = S
         ' Colours are compared as integers, so cancelling the dialog or picking the same colour
         ' changes nothing and sets no trigger.
         If CW.GraphColor <> GetIntColorFromNET(ColoreCMD.Color) Then
@@ -355,8 +355,8 @@ Public Class FrmStripChartProp2
                 Next
 
                 FormController.ActiveControl = Nothing
-                MelriZaCommonModule.ItemControllers(NumTask).PropertyList.Clear()
-                MelriZaCommonModule.ItemControllers(NumTask).ExecuteCommand(2, True)
+                MelriZaCommonModule.ItemControllers(NumTask).PendingItems.Clear()
+                MelriZaCommonModule.ItemControllers(NumTask).RefreshSelection(2, True)
             Case Else
         End Select
     End Sub
@@ -563,7 +563,7 @@ Public Class FrmStripChartProp2
 
         ' LoadRows runs at once; the form stays disabled until the next timer tick renumbers the
         ' controls and reloads again.
-        MelriZaCommonModule.ItemControllers(NumTask).DeleteSelectedVariables()
+        MelriZaCommonModule.ItemControllers(NumTask).ArrangeCalibrationItems()
         LoadRows()
 
     End Sub
@@ -706,8 +706,8 @@ Public Class FrmStripChartProp2
             Next
 
             FormController.ActiveControl = Nothing
-            MelriZaCommonModule.ItemControllers(NumTask).PropertyList.Clear()
-            MelriZaCommonModule.ItemControllers(NumTask).ExecuteCommand(2, True)
+            MelriZaCommonModule.ItemControllers(NumTask).PendingItems.Clear()
+            MelriZaCommonModule.ItemControllers(NumTask).RefreshSelection(2, True)
         End Sub
     End Class
 

@@ -53,21 +53,21 @@ Public Class clsWindowMessaging
                 ' The raw parameters are stored together with the caller flag so the receiver can
                 ' tell the request came by message. The protection string is reset to empty each
                 ' time.
-                ActiveWindowProvider.subPasswordClear.nWParam = m.WParam.ToInt32()
-                ActiveWindowProvider.subPasswordClear.nLParam = m.LParam.ToInt32()
-                ActiveWindowProvider.subPasswordClear.bCallbyWindowsMessaging = True
-                ActiveWindowProvider.subPasswordClear.strCalibrationProtectionStringforTouchScreenConfiguration = ""
+                ActiveWindowProvider.PasswordClearRequest.Category = m.WParam.ToInt32()
+                ActiveWindowProvider.PasswordClearRequest.Index = m.LParam.ToInt32()
+                ActiveWindowProvider.PasswordClearRequest.IsPending = True
+                ActiveWindowProvider.PasswordClearRequest.Message = ""
 
             Case CommonModuleAC.WM_ECTDN_NEW_CALIBRATION_PASSWORD
                 ' Same pattern as the clear request, for a new password.
-                ActiveWindowProvider.subPasswordNew.nWParam = m.WParam.ToInt32()
-                ActiveWindowProvider.subPasswordNew.nLParam = m.LParam.ToInt32()
-                ActiveWindowProvider.subPasswordNew.bCallbyWindowsMessaging = True
-                ActiveWindowProvider.subPasswordNew.strCalibrationProtectionStringforTouchScreenConfiguration = ""
+                ActiveWindowProvider.CalibrationReloadRequest.Category = m.WParam.ToInt32()
+                ActiveWindowProvider.CalibrationReloadRequest.Index = m.LParam.ToInt32()
+                ActiveWindowProvider.CalibrationReloadRequest.IsPending = True
+                ActiveWindowProvider.CalibrationReloadRequest.Message = ""
             Case CommonModuleAC.WM_ECTDN_SUSPENDCOMMUNICATION
                 ' Messages whose WParam is this display's own window id are ignored, and only
                 ' LParam 1 sets the flag.
-                If Not (m.WParam.ToInt32() = DisplayWindowHelper.GetCurrentWindowId()) Then
+                If Not (m.WParam.ToInt32() = Me.Handle.ToInt32()) Then
                     If m.LParam.ToInt32() = 1 Then
                         'TO AVOID RECURSIVE CALL
                         MelriZaCommonModule.IsLoaded = True
@@ -79,7 +79,7 @@ Public Class clsWindowMessaging
             Case CommonModuleAC.WM_ECTDN_RESUMECOMMUNICATION
                 ' Same filter as suspend: the display's own id is skipped and only LParam 1 clears
                 ' the flag.
-                If Not (m.WParam.ToInt32() = DisplayWindowHelper.GetCurrentWindowId()) Then
+                If Not (m.WParam.ToInt32() = Me.Handle.ToInt32()) Then
                     If m.LParam.ToInt32() = 1 Then
                         'TO AVOID RECURSIVE CALL
                         MelriZaCommonModule.IsLoaded = False
@@ -153,7 +153,7 @@ Public Class clsWindowMessaging
                 MelriZaCommonModule.IsImporting = True
             Case CommonModuleAC.WM_ECTDN_RELOAD_DEVICE
                 'ETECT4-703
-                MelriZaCommonModule.Reload_Current_Device_new = True
+                MelriZaCommonModule.ReloadAllRequested = True
                 'ETECT4-703
 
             Case CommonModuleAC.WM_ECTDN_CLOSE

@@ -39,7 +39,7 @@ Public Class frmDescriptorType
     End Sub
 
     Private Sub frmDescriptorType_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Carico_lingua_form(lingua, MelriZaCommonModule.OperatorName, Me, Me.Name, False)
+        Carico_lingua_form(AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, Me, Me.Name, False)
         Dim needMenu As Boolean
         ' When the calibrations are not valid the list stays empty, so OK is disabled below.
         If CalibrazioniValide(MyDb) Then
@@ -51,7 +51,7 @@ Public Class frmDescriptorType
             Dim FoundElements As List(Of String)
             ' An empty result keeps every type of the category; otherwise only types whose
             ' upper-cased ID is in the result survive.
-            FoundElements = LoggerConn.GetCurrentDescriptorECU(MelriZaCommonModule.IsGridVisible, myLoggerConn(0).ECTCommObj, DeviceCatalog, DeviceName, MyDb, Categoria, Calibration1basedindex, needMenu)
+            FoundElements = New TalvaLor.ECTScanForDevice().GetCurrentDescriptorECU(MelriZaCommonModule.IsGridVisible, AppContext.AppContext.Devices(0).ECTCommObj, DeviceCatalog, DeviceName, MyDb, Categoria, Calibration1basedindex, needMenu)
             ' rimuove dall'elenco tutti gli elementi che non matchano il general id
             If FoundElements.Count > 0 Then
                 ' Walk backwards so that RemoveAt does not shift the items still to be checked.
@@ -66,14 +66,14 @@ Public Class frmDescriptorType
         End If
         OK_Button.Enabled = DescList.Items.Count > 0
         If DescList.Items.Count = 0 Then
-            ToolTip1.SetToolTip(DescList, Messaggi(Me.Name, "TXT1", Nothing))
+            ToolTip1.SetToolTip(DescList, AppContext.LoadPhrase(Me.Name, "TXT1", Nothing))
         End If
         Text = Text & FormTitle
     End Sub
 
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
         ' Checked every 500 ms; either flag closes the dialog as cancelled.
-        If Primo_piano = True Or IsImporting Then
+        If IsPrintPreview = True Or IsImporting Then
             annulla()
         End If
     End Sub

@@ -27,7 +27,7 @@ Partial Public Class frmLog
         ' This is checked before anything is written. On failure the message is shown, no setting
         ' or log state changes, and the form stays open.
         If HasWritePermissionOnDir(_logDirectory) = False Then
-            MsgBox(LNG_GetValueWithDefault("No write permission on directory" & ": " & _logDirectory, LNG_CommonNoWritePermissionOnDirText & ": " & _logDirectory), MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, LNG_GetValueWithDefault("Error", LNG_CommonErrorText))
+            MsgBox("No write permission on directory" & ": " & _logDirectory, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Error")
             Exit Sub
         End If
 
@@ -371,7 +371,7 @@ Partial Public Class frmLog
                 _currentLog.triggerModeLogging_sBefore = 0.0#
                 _currentLog.triggerModeLogging_sAfter = 0.0#
                 _currentLog.triggerModeLogging_forEver = False
-                _currentLog.triggerModeLogging.SetFormula(Me, NUMERICOLOGICA_ESTESO_CH.ALLE, "", True, AppContext.AppContext.AlterDeviceMode)
+                _currentLog.triggerModeLogging.SetFormula(Me, MelriZaCommonModule.IsGridVisible, "", True, AppContext.AppContext.AlterDeviceMode)
                 _currentLog.triggerModeLogging.Enabled = True
         End Select
 

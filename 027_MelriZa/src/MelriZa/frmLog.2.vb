@@ -134,7 +134,7 @@ Partial Public Class frmLog
         ' This is the fallback folder in the data directory's USER\<device>.USR.
         Dim Dir_Path As String = GET_Directory_Data_ECT("") & "\USER\" & ClientHelpers.ClientUtilityModule.LastDeviceName & ".USR"
 
-        result = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceRouter, AppContext.AppContext.Gestione_RS422, ClientHelpers.ClientUtilityModule.LastDeviceName, cn_table, "Directory", False)
+        result = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, cn_table, "Directory", False)
         ' A stored directory replaces the fallback only if it exists on disk, so an empty or stale
         ' value keeps the default.
         If IO.Directory.Exists(result) Then

@@ -17,13 +17,13 @@ Partial Public Class frmLog
 
         ' Anything below one step, including zero or negative, becomes exactly one step, so the
         ' interval is never zero.
-        If intervallo < ApplicationRuntime.PollingModule.PassoCampionamentoDati_msec() Then
-            intervallo = ApplicationRuntime.PollingModule.PassoCampionamentoDati_msec()
+        If intervallo < MainWindow.MainWindowModule.UpdateIntervalMs Then
+            intervallo = MainWindow.MainWindowModule.UpdateIntervalMs
         End If
 
         ' CInt rounds halves to even: with a 100 ms step, typed 0.25 gives 2.5 steps, rounded to
         ' 2, shown as 0.2.
-        intervallo = CInt(intervallo / ApplicationRuntime.PollingModule.PassoCampionamentoDati_msec()) * ApplicationRuntime.PollingModule.PassoCampionamentoDati_msec()
+        intervallo = CInt(intervallo / MainWindow.MainWindowModule.UpdateIntervalMs) * MainWindow.MainWindowModule.UpdateIntervalMs
 
         controllo.Text = StringModule.NUM_to_STRINGA_decimali_significativi((intervallo / 1000), 3, ".")
     End Sub

@@ -182,7 +182,7 @@ Namespace MelriZa
             If Title = True Then
                 _mainGrid.Rows(8).Cells(_TmpColumnIndex).Value = FormController.ActiveControl.CustomTitle
                 ' The title row is shown only when the active window text type code is 1.
-                _mainGrid.Rows(8).Visible = MelriZaCommonModule.ItemControllers(App.DeviceStatus.CalibrationTools.GetActiveWindowIndex()).GetTextTypeCode() = 1
+                _mainGrid.Rows(8).Visible = MelriZaCommonModule.ItemControllers(App.DeviceStatus.CalibrationTools.GetActiveWindowIndex()).CountSelected() = 1
 
                 Me._mainGrid.AutoResizeRowHeadersWidth(DataGridViewRowHeadersWidthSizeMode.AutoSizeToAllHeaders)
                 Me._mainGrid.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells)

@@ -29,7 +29,7 @@ Partial Public Class frmProperties
         ' The static table index is appended in brackets only for variables that are not
         ' ElfOriented. Str puts a leading space before positive numbers and Trim removes it, so
         ' name "A" with index 5 shows "A [5]".
-        If PuntatoreGeneraleALProgetto(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented = False Then lista = " [" & Trim(Str(FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex)) & "]"
+        If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented = False Then lista = " [" & Trim(Str(FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex)) & "]"
         _mainGrid.Rows(1).Cells(iCol).Value = FormController.ActiveControl.VarAddressAndSize.VarSource.FactoryName & lista
         ' The Tag always keeps the bare factory name, without the bracketed index added to the
         ' displayed value.
@@ -119,7 +119,7 @@ Partial Public Class frmProperties
         ' always used.
         If Not _appearanceGrid Is Nothing Then
             ' Row 0 is filled but kept hidden.
-            _appearanceGrid.Rows(0).Cells(iCol).Value = StringaFonte(StandardFontSize)
+            _appearanceGrid.Rows(0).Cells(iCol).Value = StringaFonte(MelriZaCommonModule.FontDefaultNew)
             _appearanceGrid.Rows(0).Visible = False
 
             ' Colours are shown through the cell back colour, not a value. Even rows hold these

@@ -34,7 +34,7 @@ Partial Public Class frmProperties
 
         Dim ElfOrientedString As String = ""
         ' Only the first entry of DevVarAcc is asked whether the variable is ElfOriented.
-        If Not AppContext.DevVarAcc(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
+        If Not AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
             ' When the variable is not ElfOriented, the static table index is added in brackets,
             ' e.g. "Name [12]". Str puts a leading space before non-negative numbers, and Trim
             ' removes it.
@@ -199,7 +199,7 @@ Partial Public Class frmProperties
         Me._mainGrid.Rows(0).Visible = True
 
         Dim ElfOrientedString As String = ""
-        If Not AppContext.DevVarAcc(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
+        If Not AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get()).ElfOriented Then
             ' The static table index is shown only when the variable is not ElfOriented, and Trim
             ' removes the space that Str adds.
             ElfOrientedString = " [" & Trim(Str(FormController.ActiveControl.VarAddressAndSize.VarSource.StaticTableIndex)) & "]"

@@ -233,7 +233,7 @@ Partial Public Class frmProperties
     Public Sub ValueDifference(ByVal Grid As DBDataGridView, ByVal rowc As Short, ByVal rowd As Short)
         ' Highlighting is skipped entirely when CompareCTRL returns more than 1. The cell keeps
         ' whatever colour it already had.
-        If MelriZaCommonModule.ItemControllers(FormController.ActiveControl.windowindex).CompareCTRL() > 1 Then Exit Sub
+        If MelriZaCommonModule.ItemControllers(FormController.ActiveControl.windowindex).CountSelected() > 1 Then Exit Sub
 
         Try
             ' A null custom value counts as matching only when the stock cell holds an empty
@@ -262,7 +262,7 @@ Partial Public Class frmProperties
     End Sub
 
     Public Sub ComboDifference(ByVal Grid As DBDataGridView, ByVal rowc As Short, ByVal rowd As Short)
-        If MelriZaCommonModule.ItemControllers(FormController.ActiveControl.windowindex).CompareCTRL() > 1 Then Exit Sub
+        If MelriZaCommonModule.ItemControllers(FormController.ActiveControl.windowindex).CountSelected() > 1 Then Exit Sub
 
         ' There is no null guard here. The callers always set both cells first from
         ' Items(...).ToString.
@@ -276,7 +276,7 @@ Partial Public Class frmProperties
 
     'COLOR DIFFERENCE
     Public Sub ColorDifference(ByVal Grid As DBDataGridView, ByVal rowc As Short, ByVal rowd As Short)
-        If MelriZaCommonModule.ItemControllers(FormController.ActiveControl.windowindex).CompareCTRL() > 1 Then Exit Sub
+        If MelriZaCommonModule.ItemControllers(FormController.ActiveControl.windowindex).CountSelected() > 1 Then Exit Sub
 
         ' Color.Equals also compares whether a colour is named. A named colour and an ARGB colour
         ' of the same shade count as different.

@@ -27,7 +27,7 @@ Partial Public Class frmProperties
         Dim int As Integer = 0
         ' This check comes before the guard flag is set, so leaving here never leaves
         ' _isValidating stuck at True.
-        If MelriZaCommonModule.ItemControllers(FormController.ActiveControl.windowindex).GetNestingLevel() > 1 Then
+        If MelriZaCommonModule.ItemControllers(FormController.ActiveControl.windowindex).CountSelected() > 1 Then
             Exit Sub
         End If
         ' A nested call returns at once while this one is running. After this point every exit

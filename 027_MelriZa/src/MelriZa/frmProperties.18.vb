@@ -33,7 +33,7 @@ Partial Public Class frmProperties
                 ' The custom size is saved here and written back after CalcolaIndirizzoASize, so
                 ' the size set on the control is kept whatever the recalculation writes into it.
                 Dim var_dim As Integer = FormController.ActiveControl.VarAddressAndSize.VarSource.CustomSize(IsGridVisible)
-                FormController.ActiveControl.VarAddressAndSize.CalcolaIndirizzoASize(JalriRiaList(0).ECTCommObj, FormController.ActiveControl.DbMisBasePuro_get, IsGridVisible, NomeBase, 0)
+                FormController.ActiveControl.VarAddressAndSize.CalcolaIndirizzoASize(AppContext.AppContext.Devices(0).ECTCommObj, FormController.ActiveControl.DbMisBasePuro_get, IsGridVisible, NomeBase, 0)
 
                 ' This restore must stay after the recalculation call; moved above it, the saved
                 ' size would not be kept.
@@ -107,14 +107,14 @@ Partial Public Class frmProperties
         Array.Clear(ClickableSlots, 0, UBound(ClickableSlots) + 1)
         Array.Clear(RowVisibility, 0, UBound(RowVisibility) + 1)
         Array.Clear(ColumnVisibility, 0, UBound(ColumnVisibility) + 1)
-        Array.Clear(TabIsActivated, 0, UBound(TabIsActivated) + 1)
+        Array.Clear(OptionFlags, 0, UBound(OptionFlags) + 1)
         Array.Clear(SelectionFlags, 0, UBound(SelectionFlags) + 1)
     End Sub
     Public Sub ridefinisci_properties_da_controdamodificare(ByVal finestra As Integer, Optional ByVal TralasciaGrafica As Boolean = False)
 
         ' IsLocked is True while the pages are rebuilt and the clone is taken, and False again
         ' afterwards even when there is no active control.
-        IsLocked = True
+        FormController.IsLocked = True
         If Not (FormController.ActiveControl Is Nothing) Then
             AzzeraVettoriDubbio()
             Aggiorna_interfaccia_properties_da_controdamodificare(finestra, TralasciaGrafica)
@@ -125,7 +125,7 @@ Partial Public Class frmProperties
 
             _hasChanges = False
         End If
-        IsLocked = False
+        FormController.IsLocked = False
 
         ' If no tab has this name the selection is left as it is; if several match, the last one
         ' wins because the loop does not stop.
@@ -185,7 +185,7 @@ Partial Public Class frmProperties
 
 
                 Dim my_dataset As New DataSet
-                If DeviceCatalog.MyReadXML_device_MACRO(MainForm, RemoteDeviceInterface, AlterDeviceMode, my_dataset, FormController.ActiveControl.DbMisCompleto_get(), IsFirstLayoutPatternAssignment, 0, False, False, 0, 0, True, False, False, False) Then CalibrationTools.LoadColorSettings(my_dataset)
+                If DeviceCatalog.MyReadXML_device_MACRO(MainForm, RemoteDeviceManager, AlterDeviceMode, my_dataset, FormController.ActiveControl.DbMisCompleto_get(), IsFirstLayoutPatternAssignment, 0, False, False, 0, 0, True, False, False, False) Then CalibrationTools.LoadColorSettings(my_dataset)
                 my_dataset.Dispose()
             End If
 
@@ -302,8 +302,8 @@ Partial Public Class frmProperties
             'si deve uscire dalle eccezioni del monosezione
             If CtrlControllati > 1 Then
                 Dim i As Integer
-                For i = 0 To TabIsActivated.Length - 1
-                    TabIsActivated(i) = True
+                For i = 0 To OptionFlags.Length - 1
+                    OptionFlags(i) = True
                 Next
                 For i = 0 To SelectionFlags.Length - 1
                     SelectionFlags(i) = True
@@ -360,7 +360,7 @@ Partial Public Class frmProperties
                 ' Escape closes the window only when no cell edit is pending, so an edit in
                 ' progress is not lost.
                 If Not _isCellDirty Then
-                    Call chiudi()
+                    Me.Close()
                 End If
         End Select
     End Sub

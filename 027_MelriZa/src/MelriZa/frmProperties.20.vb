@@ -77,7 +77,7 @@ Partial Public Class frmProperties
 
                                         ' With more than one row no channel is preselected.
                                         ' Alignment -1 marks "no index".
-                                        If MelriZaCommonModule.ItemControllers(DevIndex).GetRowCount() > 1 Then
+                                        If MelriZaCommonModule.ItemControllers(DevIndex).CountSelected() > 1 Then
 
                                             MelriZaCommonModule.ColumnDefinitions(0).Name = ""
                                             MelriZaCommonModule.ColumnDefinitions(0).Alignment = -1
@@ -296,7 +296,7 @@ Partial Public Class frmProperties
                                         ' The chosen channel is written back to the control only
                                         ' when the controller has exactly one row, the same case
                                         ' in which it was preselected above.
-                                        If MelriZaCommonModule.ItemControllers(DevIndex).GetRowCount() = 1 Then
+                                        If MelriZaCommonModule.ItemControllers(DevIndex).CountSelected() = 1 Then
 
                                             Select Case FormController.ActiveControl.tipo
 
@@ -311,7 +311,7 @@ Partial Public Class frmProperties
                                                     FormController.ActiveControl.DtbChannelIndex = MelriZaCommonModule.ColumnDefinitions(0).Alignment
 
                                                     ' Visto che non c'è LinkedDb Rigeneriamo l'AlternateDb
-                                                    MelriZaCommonModule.ItemControllers(DevIndex).GetAlternateDbFromLinkedDb(FormController.ActiveControl)
+                                                    MelriZaCommonModule.ItemControllers(DevIndex).LoadChannelFromDatabase(FormController.ActiveControl)
 
                                                     Aggiorna_interfaccia_properties_da_controdamodificare(DevIndex, False)
                                                     ' The potentiometer also reloads its correction
@@ -382,8 +382,8 @@ Partial Public Class frmProperties
                                         End If
 
                                         ' These three steps run only after a detected change.
-                                        MelriZaCommonModule.ItemControllers(DevIndex).SalvaOst(True)
-                                        MelriZaCommonModule.ItemControllers(DevIndex).RivisualizzaDisposizione(1, False)
+                                        MelriZaCommonModule.ItemControllers(DevIndex).Modified = True
+                                        MelriZaCommonModule.ItemControllers(DevIndex).RefreshLayout(False, False)
                                         Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
 
                                     End If
@@ -522,7 +522,7 @@ Partial Public Class frmProperties
 
                                             If AltrofrmDescriptorType.ShowDialog(Me) = DialogResult.OK Then
 
-                                                PotGrid.Rows(12).Cells(_valueColumn).Value = AltrofrmDescriptorType.DescriptorName
+                                                _potGrid.Rows(12).Cells(_valueColumn).Value = AltrofrmDescriptorType.DescriptorName
 
                                                 Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
                                                 ' A new descriptor changes the correction settings,
@@ -568,7 +568,7 @@ Partial Public Class frmProperties
                                         ' The hue is stored on the control first, and the cell
                                         ' then shows the stored value.
                                         FormController.ActiveControl.CommandHue = fchrom.Hue
-                                        PulsantiGrid.Rows(6).Cells(_valueColumn).Value = FormController.ActiveControl.CommandHue
+                                        _commandGrid.Rows(6).Cells(_valueColumn).Value = FormController.ActiveControl.CommandHue
                                         Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
                                     End If
                                     AppContext.AppContext.Frozen = oldfroz

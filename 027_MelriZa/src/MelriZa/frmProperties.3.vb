@@ -938,7 +938,7 @@ Partial Public Class frmProperties
             stringa = ""
             ' Keys are built as LISTCORRTDTB0, LISTCORRTDTB1 and so on. Format(ord, "#0") adds no
             ' padding, so ord 10 gives LISTCORRTDTB10.
-            stringa = EvneZa.GetMenuItem(AppContext.LinguaggioRM, "frmProp", MelriZaCommonModule.OperatorName, "LISTCORRTDTB" & Format(ord, "#0"), "", Nothing, continua)
+            stringa = EvneZa.GetMenuItem(AppContext.AppContext.LanguageData, "frmProp", MelriZaCommonModule.OperatorName, "LISTCORRTDTB" & Format(ord, "#0"), "", Nothing, continua)
             ' The loop ends only when the lookup leaves continua False, so the list length comes
             ' from how many consecutive keys exist, not from a fixed count. A gap in the numbering
             ' ends the list at the gap.
@@ -946,7 +946,7 @@ Partial Public Class frmProperties
                 comboItems.Items.Add(stringa)
                 ' ord is a Byte, so a 256th entry would overflow and throw OverflowException.
                 ord = ord + 1
-                stringa = EvneZa.GetMenuItem(AppContext.LinguaggioRM, "frmProp", MelriZaCommonModule.OperatorName, "LISTCORRTDTB" & Format(ord, "#0"), "", Nothing, continua)
+                stringa = EvneZa.GetMenuItem(AppContext.AppContext.LanguageData, "frmProp", MelriZaCommonModule.OperatorName, "LISTCORRTDTB" & Format(ord, "#0"), "", Nothing, continua)
             Loop
 
 

@@ -66,7 +66,7 @@ Partial Public Class frmProperties
 
         ' Validation and applying values to the item run only when the active window's controller
         ' holds at least one item.
-        If MelriZaCommonModule.ItemControllers(CInt(qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl.windowindex)).GetItemCount() > 0 Then
+        If MelriZaCommonModule.ItemControllers(CInt(qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl.windowindex)).CountSelected() > 0 Then
             Dim Ok As Boolean
             validazione(CalibrationTools.GetActiveWindowIndex(), Ok)
             Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
@@ -75,7 +75,7 @@ Partial Public Class frmProperties
     Private Sub OnGridCellEndEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
         If _isLoaded Then Exit Sub
         If Not InUse(CType(sender, DBDataGridView), e.RowIndex) Then Exit Sub
-        If MelriZaCommonModule.ItemControllers(CInt(qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl.windowindex)).GetItemCount() > 0 Then
+        If MelriZaCommonModule.ItemControllers(CInt(qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl.windowindex)).CountSelected() > 0 Then
             Dim Ok As Boolean
             validazione(CalibrationTools.GetActiveWindowIndex(), Ok)
             Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
@@ -85,7 +85,7 @@ Partial Public Class frmProperties
         If _isLoaded Then Exit Sub
         If WaitPlease Then Exit Sub
         If Not InUse(CType(sender, DBDataGridView), e.RowIndex) Then Exit Sub
-        If MelriZaCommonModule.ItemControllers(CInt(qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl.windowindex)).GetItemCount() > 0 Then
+        If MelriZaCommonModule.ItemControllers(CInt(qIvtJsrW8v5l3pMirm7C.FormController.ActiveControl.windowindex)).CountSelected() > 0 Then
             validazione(CalibrationTools.GetActiveWindowIndex(), e.Cancel)
             Aggiorna_ControdaModificare_Da_Interfaccia_Properties(CalibrationTools.GetActiveWindowIndex())
         End If

@@ -48,7 +48,7 @@ Partial Public Class frmProperties
                 Verifica_Dtb()
                 ' Channel, alignment, title and description are read only in edit mode 1. In any
                 ' other mode those rows are ignored.
-                If MelriZaCommonModule.ItemControllers(finestra).GetEditMode() = 1 Then
+                If MelriZaCommonModule.ItemControllers(finestra).CountSelected() = 1 Then
                     Verifica_Channel()
                     Verifica_AlignDb()
 
@@ -243,7 +243,7 @@ Partial Public Class frmProperties
                 Verifica_TitleForeColor()
                 Verifica_TitleBackColor()
 
-                If MelriZaCommonModule.ItemControllers(finestra).GetEditMode() = 1 Then
+                If MelriZaCommonModule.ItemControllers(finestra).CountSelected() = 1 Then
                     Verifica_Channel()
                     Verifica_AlignDb()
                     Verifica_CustomTitle()
@@ -280,7 +280,7 @@ Partial Public Class frmProperties
                 ' A flag that is False means row 8 is processed. Unparsable text falls back to 27,
                 ' and the result is then clamped to 15–300; each correction is written back to the
                 ' cell. For example, 10 becomes 15 and 400 becomes 300.
-                If FormController.StatusLedFlags(8) = False Then
+                If FormController.OptionFlags(8) = False Then
                     Try
                         leddiameter = CInt(_ledGrid.Rows(8).Cells(_valueColumn).Value)
                     Catch ex As Exception
@@ -307,7 +307,7 @@ Partial Public Class frmProperties
 
                 End If
 
-                If FormController.StatusLedFlags(0) = False Then
+                If FormController.OptionFlags(0) = False Then
                     Dim LedColor As Byte
                     Dim tempint As Integer = DirectCast(_ledGrid.Rows(0).Cells(_valueColumn), DataGridViewComboBoxCell).Items.Count - 1
                     For i As Integer = 0 To tempint
@@ -341,7 +341,7 @@ Partial Public Class frmProperties
 
                 End If
 
-                If FormController.StatusLedFlags(1) = False Then
+                If FormController.OptionFlags(1) = False Then
                     Dim cifra1 As Double, cifra2 As Double
 
                     ' Val returns 0 for empty or non-numeric cells, so such cells set a limit of 0
@@ -523,7 +523,7 @@ Partial Public Class frmProperties
 
                 Verifica_Dtb()
 
-                If MelriZaCommonModule.ItemControllers(finestra).GetEditMode() = 1 Then
+                If MelriZaCommonModule.ItemControllers(finestra).CountSelected() = 1 Then
                     Verifica_Channel()
                     Verifica_AlignDb()
                     Verifica_CustomTitle()
@@ -704,7 +704,7 @@ Partial Public Class frmProperties
 
                 Verifica_Dtb()
 
-                If MelriZaCommonModule.ItemControllers(finestra).GetEditMode() = 1 Then
+                If MelriZaCommonModule.ItemControllers(finestra).CountSelected() = 1 Then
                     Verifica_Channel()
                     Verifica_AlignDb()
 
@@ -946,7 +946,7 @@ Partial Public Class frmProperties
             Case TalvaLor.MiscEnum.TipoControllo.Grafico
 
                 Verifica_Dtb()
-                If MelriZaCommonModule.ItemControllers(finestra).GetEditMode() = 1 Then
+                If MelriZaCommonModule.ItemControllers(finestra).CountSelected() = 1 Then
                     Verifica_Channel()
                 End If
 

@@ -174,7 +174,7 @@ Partial Public Class frmProperties
                         MelriZaCommonModule.ItemControllers(MyCwc.windowindex).RefreshView()
                         Dim potenziometro As Controllo_tipo_potenziometro = MelriZaCommonModule.ItemControllers(finestra).FindPotentiometer(MyCwc.MyKeyInCollection, False)
                         potenziometro.tabellaCollegatacaricataCorrettamente = False
-                        CalibrationTableTools.LoadLinkedTable(False, MyCwc, 1100, False, False)
+                        CalibrationTableTools.UpdatePotentiometerTable(False, MyCwc, 1100, False, False)
                         FormController.ActiveControl.CorrectionTypeDaDDBReadOnly = MyCwc.CorrectionTypeDaDDBReadOnly
                     End If
 
@@ -201,7 +201,7 @@ Partial Public Class frmProperties
         CalibrationTools.UpdateCommunicationEnabled(finestra)
         CalibrationTools.RefreshWindowControls(finestra)
 
-        MelriZaCommonModule.ItemControllers(finestra).UpdateLayout()
+        MelriZaCommonModule.ItemControllers(finestra).RefreshLayout(False, False)
         ' Devices are reset using the editor's pure base value, not that of any single element.
         MelriZaCommonModule.ItemControllers(finestra).ResetDevices(FormController.ActiveControl.DbMisBasePuro_get(), False)
 

@@ -144,12 +144,12 @@ Partial Public Class frmProperties
         If IsSigned(Locale.CustomConversionANDType) Then
             ' With IoY at 65536, a signed variable spans -32768 to 32767 and an unsigned one spans
             ' 0 to 65535, in raw units.
-            Locale.PotMinStrutturale_ING_scaled = -KnobController.IoY(256, MinBit_number) / 2
+            Locale.PotMinStrutturale_ING_scaled = -KnobController.IntPower(256, MinBit_number) / 2
         End If
 
-        Locale.PotMaxStrutturale_ING_scaled = KnobController.IoY(256, MinBit_number) - 1
+        Locale.PotMaxStrutturale_ING_scaled = KnobController.IntPower(256, MinBit_number) - 1
         If IsSigned(Locale.CustomConversionANDType) Then
-            Locale.PotMaxStrutturale_ING_scaled = (KnobController.IoY(256, MinBit_number) / 2 - 1)
+            Locale.PotMaxStrutturale_ING_scaled = (KnobController.IntPower(256, MinBit_number) / 2 - 1)
         End If
 
         Dim dmin As Double
@@ -166,8 +166,8 @@ Partial Public Class frmProperties
 
         ' The row headers show the structural bounds in parentheses next to their labels, while
         ' the cells show the custom limits.
-        _potGrid.Rows(3).HeaderCell.Value = Trim(AppContext.M_GetString("frmProp", "TEXT36", Nothing)) & " (" & qmino & ")"
-        _potGrid.Rows(5).HeaderCell.Value = Trim(AppContext.M_GetString("frmProp", "TEXT37", Nothing)) & " (" & qmaxo & ")"
+        _potGrid.Rows(3).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TEXT36", Nothing)) & " (" & qmino & ")"
+        _potGrid.Rows(5).HeaderCell.Value = Trim(AppContext.LoadPhrase("frmProp", "TEXT37", Nothing)) & " (" & qmaxo & ")"
         Dim lmin, lmax As Double
         lmin = (Locale.CustomScaling.Bintoing_X(Locale.PotLimMinCustom_NOT_scaled, MinBit_number, IsSigned(Locale.CustomConversionANDType)))
         lmax = Locale.CustomScaling.Bintoing_X(Locale.PotLimMaxCustom_NOT_scaled, MinBit_number, IsSigned(Locale.CustomConversionANDType))

@@ -26,7 +26,7 @@ Public Class frmSamplingValueList
 
     Private Sub frmSamplingValueList_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
-        CalneZa.EvneZa.Carico_lingua_form(TXT_LINGUA, OperatorName, Me, CType(Me.Name, String), False)
+        CalneZa.EvneZa.Carico_lingua_form(AppContext.AppContext.LanguageData, OperatorName, Me, CType(Me.Name, String), False)
 
         ' Lets Escape reach form_KeyDown even while the grid has focus.
         KeyPreview = True
@@ -56,9 +56,9 @@ Public Class frmSamplingValueList
                     Case TalvaLor.SampleType.TimeOnChange_Type, TalvaLor.SampleType.TimeOnRequest_Type, TalvaLor.SampleType.TimePolling_type
                         SamplingValueList.Rows(ctrl_aggiornabile_counter - 1).Cells("Interval").Value = CalneZa.StringModule.NUM_to_STRINGA_decimali_significativi(CTRLTABELLA.MinimumSamplingIntervalInSeconds)
                     Case TalvaLor.SampleType.Disabled_Type
-                        SamplingValueList.Rows(ctrl_aggiornabile_counter - 1).Cells("Interval").Value = Trim(TRADUCI_TRAMITE_DIZIONARIO_LINGUA_SACRED("frmSamplingValueList", "DISABLED", Nothing))
+                        SamplingValueList.Rows(ctrl_aggiornabile_counter - 1).Cells("Interval").Value = Trim(AppContext.LoadPhrase("frmSamplingValueList", "DISABLED", Nothing))
                     Case TalvaLor.SampleType.Continous
-                        SamplingValueList.Rows(ctrl_aggiornabile_counter - 1).Cells("Interval").Value = Trim(TRADUCI_TRAMITE_DIZIONARIO_LINGUA_SACRED("frmSamplingValueList", "MAXSPEED", Nothing))
+                        SamplingValueList.Rows(ctrl_aggiornabile_counter - 1).Cells("Interval").Value = Trim(AppContext.LoadPhrase("frmSamplingValueList", "MAXSPEED", Nothing))
                 End Select
             End If
         Next
@@ -74,8 +74,8 @@ Public Class frmSamplingValueList
         ' Must be set before Load runs, since Load indexes ControlCache with it.
         wincounter = WindowIndex_In
         ' These translated headers replace the placeholder texts that InitializeComponent sets.
-        SamplingValueList.Columns("VariableName").HeaderText = Trim(TRADUCI_TRAMITE_DIZIONARIO_LINGUA_SACRED("frmSamplingValueList", "NameColumnHeader", Nothing))
-        SamplingValueList.Columns("Interval").HeaderText = Trim(TRADUCI_TRAMITE_DIZIONARIO_LINGUA_SACRED("frmSamplingValueList", "IntervalColumnHeader", Nothing))
+        SamplingValueList.Columns("VariableName").HeaderText = Trim(AppContext.LoadPhrase("frmSamplingValueList", "NameColumnHeader", Nothing))
+        SamplingValueList.Columns("Interval").HeaderText = Trim(AppContext.LoadPhrase("frmSamplingValueList", "IntervalColumnHeader", Nothing))
     End Sub
 End Class
 End Namespace

@@ -18,7 +18,7 @@ Public Class frmSetCom
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub frmSetCom_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Carico_lingua_form(formUI.UIlang, MelriZaCommonModule.OperatorName, Me, Me.Name, True)
+        Carico_lingua_form(AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, Me, Me.Name, True)
         ListaCOM_AMC.Items.Clear()
         ListaCOM_ASAP.Items.Clear()
         ListaCOM_AMC.Items.Add(" -")

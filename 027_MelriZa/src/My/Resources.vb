@@ -28,7 +28,7 @@ Namespace My.Resources
         Friend ReadOnly Property Learn_default As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property Learn_off As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property Learn_on As System.Drawing.Bitmap = Nothing
-        Friend ReadOnly Property LoggerStart As System.Drawing.Bitmap = Nothing
+        Friend ReadOnly Property LoggerStart As System.IO.Stream = Nothing
         Friend ReadOnly Property MsExcel As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property Save As System.IO.Stream = Nothing
         Friend ReadOnly Property allinea_basso As System.Drawing.Bitmap = Nothing

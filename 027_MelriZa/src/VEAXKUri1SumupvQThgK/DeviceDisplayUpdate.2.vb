@@ -58,7 +58,7 @@ Namespace VEAXKUri1SumupvQThgK
                         amm -= _selectedIndexes.Count
                     End If
                     Dim kkk = _selectedIndexes(amm)
-                    For Each pippo As CtrlWinClass In MelriZaCommonModule.ControlCache(ActualUserID).Values
+                    For Each pippo As CtrlWinClass In MelriZaCommonModule.ControlCache(FormIndex).Values
                         If pippo.CtrlAggiornabile Then
                             If pippo.OrdineScritturaPerLogStoreEChart = kkk Then
                                 ' Heights are summed only for rows that come before e in the
@@ -276,7 +276,7 @@ Namespace VEAXKUri1SumupvQThgK
                                 ' its place. GrigloAssenzaUnit then makes the later layout centre
                                 ' the picture box.
                                 kkk1.MyValueVisible(False)
-                                e.LastAssignedSwitchStatus = DimmiLoStatoDelloSwitchNuovaTecnica(e, "", False)
+                                e.LastAssignedSwitchStatus = EvaluateCommandState(e, "", False)
                                 WValueWidth = DimmiIlControlloValoreCasellaDiTesto.Width
                                 WValueHeight = DimmiIlControlloValoreCasellaDiTesto.Height
                                 MeasureText(e.Fonte, BuildDisplayText(e), MeasuredWidth, FontHeight)
@@ -751,7 +751,7 @@ Namespace VEAXKUri1SumupvQThgK
                             If Not kkk2.Visible Then kkk2.Visible = True
                         Case 4
                             'led normale
-                            AssegnaledtipomisuraID(e, e.LedColorID)
+                            SetLedColor(e, e.LedColorID)
                             SetLedSize(e, e.LedOrGaugeOrCustomControlSize)
 
                             Dim kkk4 As Controllo_tipo_led
@@ -843,11 +843,11 @@ Namespace VEAXKUri1SumupvQThgK
                         Case 104, 105
                             'array
                             Dim kkk8i As Controllo_tipo_CalibrationArray
-                            kkk8i = GetCalibrationArrayControl(e.MyKeyInCollection, yu)
+                            kkk8i = GetCalibrationArray(e.MyKeyInCollection, yu)
                             Dim coregge72 = CalibrationTools.GetWindowTitle(e)
                             ' j is passed by reference to the array refresh.
                             kkk8i.refreshdacentralina(coregge72, j)
-                            If kkk8i.Stability = LorneNex.ArrayStabilitylevels.Stable Then
+                            If kkk8i.Stability = ECTConst.ArrayStabilitylevels.Stable Then
                                 ' Environment.TickCount is in milliseconds since system start,
                                 ' held as an Int32 that wraps. It is recorded only when the array
                                 ' reports Stable.

@@ -83,7 +83,7 @@ Partial Friend Class DisplayController
                                     ' application ID. If that other control has focus, this one
                                     ' stops sending and drops its forced default, so only the
                                     ' focused control drives the variable.
-                                    If FormIndex <> CalibrationTools.ActiveWindowIndex Or MelriZaCommonModule.FormStates(CInt(FormIndex)).Oggetto_focusato <> CtrlMsg.ID Then
+                                    If FormIndex <> CalibrationTools.GetActiveWindowIndex() Or MelriZaCommonModule.FormStates(CInt(FormIndex)).Oggetto_focusato <> CtrlMsg.ID Then
                                         For Each ObjGroup As Dictionary(Of Integer, TalvaLor.CtrlWinClass) In MelriZaCommonModule.ControlCache.Values
                                             For Each CtrlMsgPot As TalvaLor.CtrlWinClass In ObjGroup.Values
                                                 If (CtrlMsgPot.MyKeyInCollection <> CtrlMsg.MyKeyInCollection) Then
@@ -91,7 +91,7 @@ Partial Friend Class DisplayController
                                                         If (CtrlMsgPot.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue = CtrlMsg.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue) Then
                                                             ' VERIFICA SE POT HA FOCUS, se lo ha non togliele enable JOG
                                                             If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CtrlMsgPot.DbMisBasePuro_get).AskBaseCANId_Application_IDEFI = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CtrlMsg.DbMisBasePuro_get).AskBaseCANId_Application_IDEFI Then
-                                                                If CtrlMsgPot.windowindex = CalibrationTools.ActiveWindowIndex And MelriZaCommonModule.FormStates(CInt(CtrlMsgPot.windowindex)).Oggetto_focusato = CtrlMsgPot.ID Then
+                                                                If CtrlMsgPot.windowindex = CalibrationTools.GetActiveWindowIndex() And MelriZaCommonModule.FormStates(CInt(CtrlMsgPot.windowindex)).Oggetto_focusato = CtrlMsgPot.ID Then
                                                                     SpedisciPotAbilitato = False
                                                                     ForzaZeroAutoGenerato = 0
                                                                     ' Exit For leaves only the inner loop. The remaining
@@ -351,7 +351,7 @@ Partial Friend Class DisplayController
                                             SetPotentiometerValueText(MyTb, PassThroughText(dbl_valore_stringa))
                                         End If
                                     End If
-                                    SetLimiteScaleGraphicTermometro(CtrlMsg, valore_pot)
+                                    SetPotValue(CtrlMsg, valore_pot)
                                     UpdateSideGridLayout(CtrlMsg, MyTb)
 
                                     ' And binds tighter than Or, so this reads as CanCommunicate
@@ -402,7 +402,7 @@ Partial Friend Class DisplayController
                                                     End If
                                                 End If
 
-                                                SetLimiteScaleGraphicTermometro(CtrlMsg, valore_grafico)
+                                                SetPotValue(CtrlMsg, valore_grafico)
                                                 CtrlMsg.Valore_ULONG_DaDevice = dato_can
                                                 CtrlMsg.LastF4ValorePotComeStringa_ING = Trim(Str(dato_can))
 
@@ -428,7 +428,7 @@ Partial Friend Class DisplayController
                                     Else
                                         SetPotentiometerValueText(MyTb, PassThroughText(dbl_valore_stringa))
                                     End If
-                                    SetLimiteScaleGraphicTermometro(CtrlMsg, valore_pot)
+                                    SetPotValue(CtrlMsg, valore_pot)
                                     UpdateSideGridLayout(CtrlMsg, MyTb)
                                 End If
 
@@ -442,7 +442,7 @@ Partial Friend Class DisplayController
                                 ' Without command permission the switch image is cleared and the
                                 ' status is set to 2, whatever the device value is.
                                 If EditPermissions.CommandsAllowed Then
-                                    CtrlMsg.LastAssignedSwitchStatus = AssegnaSUNewButtonStyle(CtrlMsg, dbl_valore_stringa, Pollingfalso)
+                                    CtrlMsg.LastAssignedSwitchStatus = EvaluateCommandState(CtrlMsg, dbl_valore_stringa, Pollingfalso)
                                 Else
                                     UpdateCommandImage(CtrlMsg, BitOperation.Clear)
                                     CtrlMsg.LastAssignedSwitchStatus = 2
@@ -478,7 +478,7 @@ Partial Friend Class DisplayController
 
                                 uiCtrlMsg = GetMeasureControl(CtrlMsg.MyKeyInCollection, PropScrit)
                                 SetMeasureValueText(uiCtrlMsg, PassThroughText(dbl_valore_stringa))
-                                CtrlMsg.LastAssignedSwitchStatus = AssegnaSUNewButtonStyle(CtrlMsg, dbl_valore_stringa, Pollingfalso)
+                                CtrlMsg.LastAssignedSwitchStatus = EvaluateCommandState(CtrlMsg, dbl_valore_stringa, Pollingfalso)
                                 UpdateCommandVisibility(CtrlMsg)
 
                             Case CType(103, TalvaLor.MiscEnum.TipoControllo)
@@ -487,7 +487,7 @@ Partial Friend Class DisplayController
 
                                 uiCtrlMsg = GetMeasureControl(CtrlMsg.MyKeyInCollection, PropScrit)
                                 SetMeasureValueText(uiCtrlMsg, PassThroughText(dbl_valore_stringa))
-                                CtrlMsg.LastAssignedSwitchStatus = AssegnaSUNewButtonStyle(CtrlMsg, dbl_valore_stringa, Pollingfalso)
+                                CtrlMsg.LastAssignedSwitchStatus = EvaluateCommandState(CtrlMsg, dbl_valore_stringa, Pollingfalso)
                                 UpdateCommandVisibility(CtrlMsg)
 
                             Case TalvaLor.MiscEnum.TipoControllo.CBitPushButton

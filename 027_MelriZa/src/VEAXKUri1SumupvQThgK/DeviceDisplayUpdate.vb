@@ -250,7 +250,7 @@ Partial Friend Class DisplayController
     Private Sub ScaleFonts(ByVal b As Control)
 
         Dim fontSize As Single = CalneZa.FontModule.GetCustomFontSize(ZoomFactor)
-        Dim cc As New ControlsCollection(b)
+        Dim cc As New MelriZa.ControlsCollection(b)
         For Each c As Control In cc.Controls
             Dim ty = c.GetType()
             If ty.GetProperty("Font") IsNot Nothing Then
@@ -408,7 +408,7 @@ Partial Friend Class DisplayController
                 co.Valore_FLOAT_DaDevice = valueDouble
                 ' The hex text is built from the value after ForcePositive, so it must stay after
                 ' this line; for example 255 gives "FF".
-                co.Valore_ULONG_DaDevice = ECTCommObj1(0).ECTCommObj.ForcePositive(newValueULONG, co)
+                co.Valore_ULONG_DaDevice = AppContext.AppContext.Devices(0).ECTCommObj.ForcePositive(newValueULONG, co)
 
                 co.DatoHex_Interpretato = Hex(co.Valore_ULONG_DaDevice)
 

@@ -334,7 +334,7 @@ Partial Friend Class DisplayController
     End Function
 
     Public Sub MeasureText(ByVal iFont As Font, ByVal s As String, ByRef iWidth As Integer, ByRef iHeight As Integer)
-        Dim ResultingSize As System.Drawing.SizeF = MessageBoxHelper.MeasureTextSize(AppContext.AppContext.DrawingSurface, s, iFont)
+        Dim ResultingSize As System.Drawing.SizeF = DialogService.MessageBoxHelper.MeasureTextSize(AppContext.AppContext.DrawingSurface, s, iFont)
 
         ' The implicit conversion to Integer rounds to nearest, with ties to even. For example,
         ' 12.5 gives 12 and 13.5 gives 14.

@@ -35,7 +35,7 @@ Partial Friend Class DisplayController
                     ' compatible; otherwise message 197 is shown and nothing changes.
                     If Not AllSelectedCompatible() Then
                         Dim messageArgs(-1) As String
-                        MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.MessageCatalog, MelriZaCommonModule.OperatorName, MsgBoxStyle.Exclamation, 197, messageArgs)
+                        DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.Exclamation, 197, messageArgs)
                         Exit Sub
                     End If
             End Select

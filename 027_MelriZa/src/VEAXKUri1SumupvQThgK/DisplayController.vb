@@ -250,7 +250,7 @@ Partial Friend Class DisplayController
     Public Sub UpdateStatusStrip()
         If MelriZaCommonModule.FormStates(FormIndex).LogEnable = True Then
 
-            PutToolTip()
+            DisableLogging()
         Else
             EnableLogging()
         End If
@@ -261,7 +261,7 @@ Partial Friend Class DisplayController
         Dim back_img As Image = Nothing
         Dim write_img As Image = Nothing
         Dim var_img As Image = Nothing
-        SetActionStatus(back_img, write_img, var_img)
+        SetdFgicoBIcon(back_img, write_img, var_img)
 
         ' The items are found by indexes held in CalibrationTools. They are shown only while
         ' logging is on, and the write icon is hidden whenever LogService.IsWriteEnabled is False.
@@ -353,7 +353,7 @@ Partial Friend Class DisplayController
                 Case 3
                     StartEditingControl(b)
                 Case 4
-                    StartGroupEditing(b)
+                    StartValueEditing(b)
                 Case 5
                     StartSliderEditing(b)
 
@@ -562,7 +562,7 @@ Partial Friend Class DisplayController
                     ' offsetX and offsetY stay 0. For example, left 100, top 50, width 80 and
                     ' height 30 give a top strip at (100,48), a bottom one at (100,80), a left one
                     ' at (98,50) and a right one at (180,50).
-                    GetSelectionBounds(selLeft, selTop, selWidth, selHeight)
+                    MinLimitsSel(selLeft, selTop, selWidth, selHeight)
                     _rangeMin.PosY = selTop - 2 + offsetY
                     _rangeMin.PosX = selLeft + offsetX
                     _rangeMin.Height = 1

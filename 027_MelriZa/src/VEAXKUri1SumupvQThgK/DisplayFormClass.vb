@@ -250,7 +250,7 @@ Namespace VEAXKUri1SumupvQThgK
 
                     Dim file_da_leggere As String = MelriZaCommonModule.FormStates(IdxWin).Base.DeviceCompleFileName_full
 
-                    Dim myECTLimitClass As New TalvaLor.ECTLimitsClass(AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.GridFilterService, AppContext.AppContext.RunningLocation, MelriZaCommonModule.OperatorName)
+                    Dim myECTLimitClass As New TalvaLor.ECTLimitsClass(AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.GridFilterService, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName)
                     If myECTLimitClass.Leggi_valori_formula_on_line(CType(AppContext.AppContext.MainForm, System.Windows.Forms.Form).Text, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), myform, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, file_da_leggere, 1, Dictionary_Variabili_da_Formula) = True Then
                         Error_on_formula = True
                     End If
@@ -394,7 +394,7 @@ Namespace VEAXKUri1SumupvQThgK
                     ContentPanel.Refresh()
 
                     'Per aggiornare eventuale scrollbar multiwindow/ multifinestra
-                    Dim myTabContainer As MelriZa.UserControlTabContainer = App.DeviceStatus.CalibrationTools.FindPageByKey(ActiveWindowProvider.GetActiveWindowKey())
+                    Dim myTabContainer As MelriZa.UserControlTabContainer = App.DeviceStatus.CalibrationTools.FindPageByKey(ActiveWindowProvider.GetActivePageKey())
                     ' In multi-window view the tab container's bar must relayout to account for
                     ' the new scrollbar.
                     If myTabContainer IsNot Nothing Then
@@ -473,7 +473,7 @@ Namespace VEAXKUri1SumupvQThgK
                     For Each ctrl_winclass_a As TalvaLor.CtrlWinClass In MelriZaCommonModule.ControlCache(IdxWin).Values
                         If ctrl_winclass_a.CtrlAggiornabile = True Then
                             If ctrl_winclass_a.OrdineScritturaPerLogStoreEChart = ordine_di_lettura Then
-                                SetupControlAndFormSource(enbable_graf, ctrl_winclass_a, -1, False, True, True)
+                                LayoutDisplayControl(enbable_graf, ctrl_winclass_a, -1, False, True, True)
                                 ' Only the first control with a matching order number is set up.
                                 ' If two controls shared a number, that first one would be set up
                                 ' once per occurrence.
@@ -506,7 +506,7 @@ Namespace VEAXKUri1SumupvQThgK
                             End If
                         End If
 
-                        SetupControlAndFormSource(enbable_graf, ctrl_winclass_a, -1, False, True, True)
+                        LayoutDisplayControl(enbable_graf, ctrl_winclass_a, -1, False, True, True)
                     End If
                 Next
             End If

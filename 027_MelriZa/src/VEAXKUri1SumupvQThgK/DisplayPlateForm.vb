@@ -103,7 +103,7 @@ Namespace VEAXKUri1SumupvQThgK
                         ' Exceptions from the display handlers are swallowed so the dequeue and
                         ' the flag restore below still run.
                         Try
-                            Dim scaleHandler As New ControlScaleHandler(AddressOf Me.SetControlValue)
+                            Dim scaleHandler As New ControlScaleHandler(AddressOf Me.SetFreedomSliderValue)
                             scaleHandler.Invoke(cachedControl, ScaledValue)
                         Catch ex As Exception
 
@@ -291,7 +291,7 @@ RestoreUpdater:
                         cachedControl.LarghezzaTesto1 = 0
                         cachedControl.LarghezzaTesto2 = 0
                         cachedControl.LarghezzaTestoV = 0
-                        Me.RenderControl(False, cachedControl, -1, False, True, True)
+                        Me.LayoutDisplayControl(False, cachedControl, -1, False, True, True)
                         Me.PushRedoState(cachedControl)
 
                         targetControl.Visible = True
@@ -410,7 +410,7 @@ RestoreUpdater:
                             arranged.posx = currentX * AppContext.AppContext.GridStep
                             arranged.posy = currentY * AppContext.AppContext.GridStep
 
-                            Me.RenderControl(False, arranged, CalibrationTools.FlagBits, False, True, True)
+                            Me.LayoutDisplayControl(False, arranged, CalibrationTools.FlagBits, False, True, True)
                             targetControl.Visible = True
                             Me.PushRedoState(arranged)
                         End If

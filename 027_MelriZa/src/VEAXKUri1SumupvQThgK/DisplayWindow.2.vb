@@ -31,7 +31,7 @@ Partial Friend Class DisplayController
                 RefreshSelection(2, False)
 
             Case "WINEDITOR_POPUP_RGBCOLOR"
-                EditRgbColor()
+                PickColor()
 
             Case "WINEDITOR_POPUP_SELECTALL"
                 For Each item As CtrlWinClass In MelriZaCommonModule.ControlCache(FormIndex).Values
@@ -102,7 +102,7 @@ Partial Friend Class DisplayController
                 ArrangeCalibrationItems()
 
             Case "WINEDITOR_POPUP_COPY"
-                CopySelectedControls()
+                BeginResizeSelection()
 
             Case "WINEDITOR_POPUP_MOVE"
                 BeginMoveSelection()
@@ -117,7 +117,7 @@ Partial Friend Class DisplayController
                 ActivateMoveMode()
 
             Case "WINEDITOR_POPUP_REDIM"
-                ResizeSelectedControls()
+                ActivateEditMode()
 
             Case "WINEDITOR_POPUP_SIZERESET"
                 ResetSelectedControls()
@@ -126,7 +126,7 @@ Partial Friend Class DisplayController
                 ApplyChangesToSelection(True, True)
 
             Case "WINEDITOR_POPUP_SAMPLINGHANDLING"
-                ShowSamplingHandling()
+                ShowRefreshIntervalDialog()
 
             Case "WINEDITOR_POPUP_SAMPLINGVALUELIST"
                 ShowSamplingValueList()
@@ -221,7 +221,7 @@ Partial Friend Class DisplayController
             UpdateStatusItems()
             App.DeviceStatus.CalibrationTools.SelectLearnDatabase()
             App.DeviceStatus.CalibrationTools.UpdateLearnCheckbox()
-            App.DeviceStatus.CalibrationTools.UpdateSamplingCheckbox()
+            App.DeviceStatus.CalibrationTools.BuildRequestedSamplingRates()
             App.DeviceStatus.CalibrationTools.UpdateEngineCheckbox()
             Modified = True
             If MelriZaCommonModule.FormStates(FormIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE Then
@@ -235,7 +235,7 @@ Partial Friend Class DisplayController
                     If item.posy <> posY * AppContext.AppContext.GridStep Then item.posy = posY * AppContext.AppContext.GridStep
                     ' The item is updated before it is looked up, so the height read below
                     ' reflects its new position.
-                    UpdateControl(True, item, -1, False, True, True)
+                    LayoutDisplayControl(True, item, -1, False, True, True)
                     ' If the lookup fails, this placeholder's empty size is used. The step then
                     ' advances by only the one-unit gap before snapping.
                     Dim foundControl As New System.Windows.Forms.Control

@@ -38,7 +38,7 @@ Partial Friend Class DisplayController
         Dim ybase As Integer = _dragStartY
         Dim gn As Integer : Dim hw As Integer = 0 : Dim bsize As Integer = 0
         Dim CtrlDefaultDescriptor As String = "", CtrlDefaultDescriptorCategory As String = "", CtrlDefaultDbMisCompleto As String = "", CtrlDefaultDeviceCompleFileName_full As String = ""
-        GetControlCtrlDefault(CtrlDefaultDescriptor, CtrlDefaultDescriptorCategory, CtrlDefaultDbMisCompleto, CtrlDefaultDeviceCompleFileName_full)
+        GetMeasureDatabaseNames(CtrlDefaultDescriptor, CtrlDefaultDescriptorCategory, CtrlDefaultDbMisCompleto, CtrlDefaultDeviceCompleFileName_full)
         Dim AddresBaseCompleteListChanged As Boolean = False
         Dim CorForm2 As Boolean = False
         Dim found As Boolean = False
@@ -62,10 +62,10 @@ Partial Friend Class DisplayController
                 cCt.CtrlAggiornabile = True : MelriZaCommonModule.ControlCache(FormIndex).Add(cCt.ID, cCt) : BuildControl(cCt)
 
                 Dim acc As Boolean = True : Dim lingr As Integer = -1 : Dim addallgrid As Boolean = False
-                AggiungiAllaGriglia(acc, cCt, lingr, addallgrid, True, True)
+                LayoutDisplayControl(acc, cCt, lingr, addallgrid, True, True)
                 ' Every new control is selected, so a batch ends with all of its controls
                 ' selected.
-                PushRedoState(cCt) : cCt.Selected = True : UltimoControlloSelezionato(FormIndex)
+                PushRedoState(cCt) : cCt.Selected = True : CalibrationTools.RenumberControlsOrder(FormIndex)
 
             Case 2, 4, 5
                 MelriZaCommonModule.CurrentConfig.SourceText = CalibrationLoader.StoredText
@@ -91,7 +91,7 @@ Partial Friend Class DisplayController
                 If MelriZaCommonModule.CurrentConfig.ChFormChannel <> "" And MelriZaCommonModule.ColumnDefinitions(0).Name <> "" Then
                     Dim fm As String = ""
 
-                    If MelriZaCommonModule.FormStates(FormIndex).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
+                    If MelriZaCommonModule.FormStates(FormIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
                         CalibrationTools.LoadColorSettings(MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
                         Dim pre As Boolean = False
                         DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, MelriZaCommonModule.CurrentConfig.ChFormDevice, fm)
@@ -131,11 +131,11 @@ Partial Friend Class DisplayController
                             Select Case tipo
                                 Case 5
                                     ' Gauge scaling runs after the control is cached and built.
-                                    PollingModule.ComputeGaugeScale(FormIndex, cCt)
+                                    ApplicationRuntime.PollingModule.ComputeGaugeScale(FormIndex, cCt)
                             End Select
 
                             Dim acc2 As Boolean = True : Dim lingr As Integer = -1 : Dim addallgrid As Boolean = False
-                            AggiungiAllaGriglia(acc2, cCt, lingr, addallgrid, True, True)
+                            LayoutDisplayControl(acc2, cCt, lingr, addallgrid, True, True)
                             ' If the control is not found, Dimmi stays a blank Control with zero
                             ' size. The next element then moves down by only the fixed gap.
                             Dim Dimmi As New Control : TryGetControl(cCt.MyKeyInCollection, CorForm2, Dimmi)
@@ -151,7 +151,7 @@ Partial Friend Class DisplayController
                             If (_dragStartY + Dimmi.Height) > ContentPanel.Height - ChartPane.HeightOfTaskBar() - 0 Then
                                 _dragStartY = ybase : _dragStartX += gn : _dragStartX = CalibrationTools.SnapToNearestEightMultiple(_dragStartX) : gn = 0
                             End If
-                            PushRedoState(cCt) : cCt.Selected = True : UltimoControlloSelezionato(FormIndex)
+                            PushRedoState(cCt) : cCt.Selected = True : CalibrationTools.RenumberControlsOrder(FormIndex)
                             ' Any new log-grid entry triggers the log column rebuild at the end.
                             If LogService.AggiungiAllaGrigliadefgrid(cCt, False, False) Then AddresBaseCompleteListChanged = True
                         Next i
@@ -179,7 +179,7 @@ Partial Friend Class DisplayController
                 If MelriZaCommonModule.CurrentConfig.ChFormDevice <> "" And MelriZaCommonModule.ColumnDefinitions(0).Name <> "" Then
                     Dim fm As String = ""
 
-                    If MelriZaCommonModule.FormStates(FormIndex).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
+                    If MelriZaCommonModule.FormStates(FormIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
                         Dim pre As Boolean = False
                         DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.DeviceCatalog, AppContext.Devices(0).ECTCommObj, ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, pre, True, True, MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, MelriZaCommonModule.CurrentConfig.ChFormDevice, fm)
                         gn = 0
@@ -206,7 +206,7 @@ Partial Friend Class DisplayController
                             KnobController.RecalculateKnobRange(FormIndex, cCt)
 
                             Dim acc2 As Boolean = True : Dim lingr As Integer = -1 : Dim addallgrid As Boolean = False
-                            AggiungiAllaGriglia(acc2, cCt, lingr, addallgrid, True, True)
+                            LayoutDisplayControl(acc2, cCt, lingr, addallgrid, True, True)
                             Dim Dimmi As New Control : TryGetControl(cCt.MyKeyInCollection, CorForm2, Dimmi)
                             If Dimmi.Width > gn Then gn = Dimmi.Width
                             ' Knobs leave a gap of 3 between rows, where other elements leave 1.
@@ -215,7 +215,7 @@ Partial Friend Class DisplayController
                             If (_dragStartY + Dimmi.Height) > ContentPanel.Height - ChartPane.HeightOfTaskBar() - 0 Then
                                 _dragStartY = ybase : _dragStartX += gn : _dragStartX = CalibrationTools.SnapToNearestEightMultiple(_dragStartX) : gn = 0
                             End If
-                            PushRedoState(cCt) : cCt.Selected = True : UltimoControlloSelezionato(FormIndex)
+                            PushRedoState(cCt) : cCt.Selected = True : CalibrationTools.RenumberControlsOrder(FormIndex)
                             If LogService.AggiungiAllaGrigliadefgrid(cCt, False, False) Then AddresBaseCompleteListChanged = True
                         Next i
                     End If
@@ -287,7 +287,7 @@ Partial Friend Class DisplayController
                     ' ELF-oriented devices must return a channel name. Other devices must return a
                     ' Position of 0 or more.
                     If MelriZaCommonModule.CurrentConfig.ChFormDevice <> "" And ((MelriZaCommonModule.ColumnDefinitions(0).Name <> "" And isElf) Or (MelriZaCommonModule.ColumnDefinitions(0).Position >= 0 And Not isElf)) Then
-                        If MelriZaCommonModule.FormStates(FormIndex).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
+                        If MelriZaCommonModule.FormStates(FormIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then
                             CalibrationTools.LoadColorSettings(MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
                             Dim dtbbase As DataTable
                             Select Case tipo
@@ -338,7 +338,7 @@ Partial Friend Class DisplayController
                                 cCt.CtrlAggiornabile = False
                                 ' Here the calibration data is loaded before PushUndoState, so the
                                 ' undo snapshot already holds it.
-                                TryLoadCalibration(AppContext.SendErrorOrReport, cCt, dtbbase, MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, fm)
+                                TryLoadCalibration(AppContext.AppContext.MainForm, cCt, dtbbase, MelriZaCommonModule.FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, fm)
                                 PushUndoState(cCt)
                                 AppContext.Devices(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(MelriZaCommonModule.IsGridVisible, cCt)
                                 Select Case tipo
@@ -356,14 +356,14 @@ Partial Friend Class DisplayController
                                 cCt.CalibrationArray_Reset_Layout = True
                                 MelriZaCommonModule.ControlCache(FormIndex).Add(cCt.ID, cCt) : BuildControl(cCt)
                                 Dim acc3 As Boolean = True : Dim lingr As Integer = -1 : Dim addallgrid As Boolean = False
-                                AggiungiAllaGriglia(acc3, cCt, lingr, addallgrid, True, True)
+                                LayoutDisplayControl(acc3, cCt, lingr, addallgrid, True, True)
                                 Dim Dimmi As New Control : TryGetControl(cCt.MyKeyInCollection, CorForm2, Dimmi)
                                 If Dimmi.Width > gn Then gn = Dimmi.Width
                                 ' Calibration lists never wrap into a new column; they keep
                                 ' stacking downward.
                                 _dragStartY = _dragStartY + Dimmi.Height + 1
                                 _dragStartY = CalibrationTools.SnapToNearestEightValue(_dragStartY)
-                                PushRedoState(cCt) : cCt.Selected = True : UltimoControlloSelezionato(FormIndex)
+                                PushRedoState(cCt) : cCt.Selected = True : CalibrationTools.RenumberControlsOrder(FormIndex)
                                 If LogService.AggiungiAllaGrigliadefgrid(cCt, False, False) Then AddresBaseCompleteListChanged = True
                                 ' The calibration entry is built and sent only when the window
                                 ' holds exactly one object.
@@ -425,7 +425,7 @@ Partial Friend Class DisplayController
 
                     ' The database is selected from the value built by DbMis_set. If it fails, no
                     ' undo state is pushed and no control is added.
-                    If MelriZaCommonModule.FormStates(FormIndex).setCurrentDtb(AppContext.SendErrorOrReport, AppContext.cMyHelpFile, cCt.DbMisCompleto_get(), AppContext.DeviceCatalog) = True Then
+                    If MelriZaCommonModule.FormStates(FormIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, cCt.DbMisCompleto_get(), AppContext.DeviceCatalog) = True Then
                         ' Undo is pushed only once the database is selected.
                         PushUndoState(cCt)
                         Dim pre As Boolean = False
@@ -446,8 +446,8 @@ Partial Friend Class DisplayController
                         cCt.SamplingType = CType(0, SamplingTypes)
                         cCt.CtrlAggiornabile = True : MelriZaCommonModule.ControlCache(FormIndex).Add(cCt.ID, cCt) : BuildControl(cCt)
                         Dim acc1 As Boolean = True : Dim lingr As Integer = -1 : Dim addallgrid As Boolean = False
-                        AggiungiAllaGriglia(acc1, cCt, lingr, addallgrid, True, True)
-                        PushRedoState(cCt) : cCt.Selected = True : UltimoControlloSelezionato(FormIndex)
+                        LayoutDisplayControl(acc1, cCt, lingr, addallgrid, True, True)
+                        PushRedoState(cCt) : cCt.Selected = True : CalibrationTools.RenumberControlsOrder(FormIndex)
                         If LogService.AggiungiAllaGrigliadefgrid(cCt, False, False) Then AddresBaseCompleteListChanged = True
                     End If
                 Else

@@ -281,7 +281,7 @@ Partial Friend Class DisplayController
         ' Scrolling moves controls, so the control order is rebuilt and the active control and
         ' pending selection are dropped before the selection is redrawn.
         RebuildControlOrder(True)
-        Editing.FormController.ActiveControl = Nothing
+        FormController.ActiveControl = Nothing
         PendingItems.Clear()
         RefreshSelection(3, False)
     End Sub
@@ -414,12 +414,12 @@ Partial Friend Class DisplayController
                 If value Then
                     If _dirtyMarker = "" Then
                         _dirtyMarker = "* "
-                        UpdateTitle("")
+                        UpdateCaption("")
                     End If
                 Else
                     If _dirtyMarker = "* " Then
                         _dirtyMarker = ""
-                        UpdateTitle("")
+                        UpdateCaption("")
                     End If
                 End If
             End If

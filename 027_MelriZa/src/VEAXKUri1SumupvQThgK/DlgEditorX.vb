@@ -176,7 +176,7 @@ Partial Friend Class DisplayController
     '----------------------------------------------------------------------------------------------------------
 
     Sub HandlePotentiometerMouseDown(sender As Object, e As MouseEventArgs)
-        If Not IsMouseInputAllowed() Then
+        If Not CanHandleMouse() Then
             Exit Sub
         End If
         Dim KeyofMySender As String = CType(sender, Controllo_tipo_potenziometro).CtrlWinKey
@@ -221,7 +221,7 @@ Partial Friend Class DisplayController
     '----------------------------------------------------------------------------------------------------------
 
     Sub HandleLedMouseDown(sender As Object, e As MouseEventArgs)
-        If Not IsMouseInputAllowed() Then
+        If Not CanHandleMouse() Then
             Exit Sub
         End If
         Dim KeyofMySender As String = CType(sender, Controllo_tipo_led).CtrlWinKey
@@ -253,10 +253,10 @@ Partial Friend Class DisplayController
     '----------------------------------------------------------------------------------------------------------
 
     Sub Controllo_tipo_3STATEMdown(sender As Object, e As MouseEventArgs)
-        If Not IsMouseInputAllowed() Then
+        If Not CanHandleMouse() Then
             Exit Sub
         End If
-        Dim KeyofMySender As String = CType(sender, ThreeState).CtrlWinKey
+        Dim KeyofMySender As String = CType(sender, ECT3StateControl.ThreeState).CtrlWinKey
         Dim CtrlItem As CtrlWinClass
         Dim TempExists As Boolean
         CtrlItem = CalibrationTools.FindControlByKey(KeyofMySender, TempExists)
@@ -290,7 +290,7 @@ Partial Friend Class DisplayController
     '----------------------------------------------------------------------------------------------------------
 
     Sub HandleGaugeMouseDownFromChild(sender As Object, e As MouseEventArgs)
-        If Not IsMouseInputAllowed() Then
+        If Not CanHandleMouse() Then
             Exit Sub
         End If
         Dim KeyofMySender As String = CType(sender, Controllo_tipo_Gauge).CtrlWinKey
@@ -362,7 +362,7 @@ Partial Friend Class DisplayController
         Dim KeyofMySender As String = CType(sender, Controllo_tipo_potenziometro).CtrlWinKey
         Dim TempExists As Boolean
         Dim ItemInCollection As CtrlWinClass = CalibrationTools.FindControlByKey(KeyofMySender, TempExists)
-        Call LeftClickMouseOperation(ItemInCollection)
+        Call SelectControl(ItemInCollection)
 
     End Sub
     '----------------------------------------------------------------------------------------------------------
@@ -381,7 +381,7 @@ Partial Friend Class DisplayController
         Dim TempExists As Boolean
         Dim ItemInCollection As CtrlWinClass = CalibrationTools.FindControlByKey(KeyofMySender, TempExists)
 
-        Call LeftClickMouseOperation(ItemInCollection)
+        Call SelectControl(ItemInCollection)
 
     End Sub
     '----------------------------------------------------------------------------------------------------------
@@ -390,10 +390,10 @@ Partial Friend Class DisplayController
         If FormStates(FormIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = False Then
             Exit Sub
         End If
-        Dim KeyofMySender As String = CType(sender, ThreeState).CtrlWinKey
+        Dim KeyofMySender As String = CType(sender, ECT3StateControl.ThreeState).CtrlWinKey
         Dim TempExists As Boolean
         Dim ItemInCollection As CtrlWinClass = CalibrationTools.FindControlByKey(KeyofMySender, TempExists)
-        Call LeftClickMouseOperation(ItemInCollection)
+        Call SelectControl(ItemInCollection)
     End Sub
     '----------------------------------------------------------------------------------------------------------
 
@@ -414,7 +414,7 @@ Partial Friend Class DisplayController
         Dim KeyofMySender As String = CType(sender, Controllo_tipo_Gauge).CtrlWinKey
         Dim TempExists As Boolean
         Dim ItemInCollection As CtrlWinClass = CalibrationTools.FindControlByKey(KeyofMySender, TempExists)
-        Call LeftClickMouseOperation(ItemInCollection)
+        Call SelectControl(ItemInCollection)
     End Sub
     '----------------------------------------------------------------------------------------------------------
 
@@ -435,7 +435,7 @@ Partial Friend Class DisplayController
             MyCtrImgOn.TabStop = False
             MyCtrImgOn.Visible = True
 
-            AddHandler MyCtrImgOn.MouseDown, AddressOf CommandPicture_MouseDown
+            AddHandler MyCtrImgOn.MouseDown, AddressOf OnCommandImageMouseDown
         Else
             If MyCtrlParent.CommandSizeIsDefined = False Then
                 Dim MyCtrImgOn As PictureBox = MyTpctm.Controls(MyTpctm.CommandIndex)

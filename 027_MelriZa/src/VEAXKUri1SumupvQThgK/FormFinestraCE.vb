@@ -100,9 +100,9 @@ Partial Friend Class DisplayController
                     Case 0, 256, 512, 1280
                         ' converto il comando in esadecimale e lo trasformo in valore fisico
                         localCommandVal_Double = ValTollerante_EsaDecSeparatori(CommandValue, False)
-                        If Not c.CustomTipoBase = BASE_ESADECIMALE Then
-                            Double_ON_State = Conversione_Da_Base10(base_to_dec(c.CommandValue_ON, c.CustomTipoBase), c.CustomTipoBase)
-                            Double_OFF_State = Conversione_Da_Base10(base_to_dec(c.CommandValue_OFF, c.CustomTipoBase), c.CustomTipoBase)
+                        If Not CommandBase(c) = BASE_ESADECIMALE Then
+                            Double_ON_State = CalneZa.StringModule.ValVirgole(c.CommandValue_ON, False)
+                            Double_OFF_State = CalneZa.StringModule.ValVirgole(c.CommandValue_OFF, False)
                         Else
                             Double_ON_State = ValTollerante_EsaDecSeparatori(c.CommandValue_ON, False)
                             Double_OFF_State = ValTollerante_EsaDecSeparatori(c.CommandValue_OFF, False)
@@ -505,7 +505,7 @@ Partial Friend Class DisplayController
             ' window editor and no area selection starts.
             If CalibrationTools.IsLocked And Not (FormStates(FormIndex).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE) Then
                 ' pipe per invio dati strumento per reg posizioni in window editor
-                ShowPopupAt(AppContext.AppContext.EditorForm, e.X, e.Y)
+                ShowPopupAt(AppContext.AppContext.MainForm, e.X, e.Y)
                 Exit Sub
             End If
             ' gestione aree selezione
@@ -541,7 +541,7 @@ Partial Friend Class DisplayController
                         _dragStartX = e.X
                         _dragStartY = e.Y
                         ResetPopupState()
-                        ShowContextMenuAt(e.X, e.Y)
+                        ShowContextMenu(e.X, e.Y)
                 End Select
             End If
         End If

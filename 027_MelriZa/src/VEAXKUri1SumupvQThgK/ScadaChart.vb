@@ -63,14 +63,14 @@ Partial Friend Class DisplayController
                     If (ctrlincollato.CtrlAggiornabile) Then
                         Select Case ctrlincollato.tipo
                             Case 6
-                                CalibrationTableTools.AddNewSlidingBar(False, ctrlincollato, 1100, False, CreatoDeviceDriver)
+                                CalibrationTableTools.UpdatePotentiometerTable(False, ctrlincollato, 1100, False, CreatoDeviceDriver)
                                 KnobController.RecalculateKnobRange(ctrlincollato.windowindex, ctrlincollato)
                                 If KnobController.IsCommunicating Then
                                     If ctrlincollato.PotSliderID = 7 Then
                                         ' The pointer value comes from the controller of the
                                         ' source window, read with the source control. It is not
                                         ' taken from the new copy.
-                                        ApplyPointerDefault(ctrlincollato, MelriZaCommonModule.ItemControllers(CtrlCopiato.windowindex).GetClampedPointerValue(CtrlCopiato))
+                                        SetPotValue(ctrlincollato, MelriZaCommonModule.ItemControllers(CtrlCopiato.windowindex).GetClampedPointerValue(CtrlCopiato))
                                     End If
                                 End If
                             Case 5
@@ -96,7 +96,7 @@ Partial Friend Class DisplayController
             Me.MarkAllControlsUpdated(FormIndex)
             CalibrationTools.UpdateCommunicationEnabled(FormIndex)
             CalibrationTools.RefreshWindowControls(FormIndex)
-            Me.AlignWindowControls()
+            Me.RefreshLayout(False, False)
             If FormController.ActiveControl IsNot Nothing Then
                 ResetDevices(FormController.ActiveControl.DbMisBasePuro_get(), False)
             End If

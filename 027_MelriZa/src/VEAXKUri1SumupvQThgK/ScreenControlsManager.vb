@@ -134,7 +134,7 @@ Partial Friend Class DisplayController
         ' height is 19 × 1.25 = 23.75, stored as 24.
         Dim headerSize As Integer = 19 * (FontModule.GetScreenFontSize(My.Forms.frmMDI) / 96)
 
-        Dim indirizzo As ULong = ctrl.VarAddressAndSize.VarSource.FullAddressProperty(VarAddressAndSize.AddressType.Memory).ReadOnlyAddressValue
+        Dim indirizzo As ULong = ctrl.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible).ReadOnlyAddressValue
         Dim dumpGrid As CalneZa.DBDataGridView = dumpControl.MyDump
 
         ' The width arithmetic below assumes 8 pixels per character, which only fits this

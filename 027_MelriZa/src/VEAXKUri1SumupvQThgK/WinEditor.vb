@@ -45,8 +45,8 @@ Namespace VEAXKUri1SumupvQThgK
                 ' Ctrl+Z/Y/C run only while editing is enabled. The key still continues into the
                 ' Select below, where it reaches Case Else.
                 If e.KeyCode = Keys.Z AndAlso e.Control Then ReloadAndFocus()
-                If e.KeyCode = Keys.Y AndAlso e.Control Then RedoChange()
-                If e.KeyCode = Keys.C AndAlso e.Control Then CopySelection()
+                If e.KeyCode = Keys.Y AndAlso e.Control Then Redo()
+                If e.KeyCode = Keys.C AndAlso e.Control Then BeginResizeSelection()
             End If
 
             Select Case e.KeyCode
@@ -54,14 +54,14 @@ Namespace VEAXKUri1SumupvQThgK
 
                 ' Escape works in priority order. A locked or running calibration is reset first.
                 ' Otherwise open writers are disabled. Only when neither applies is this window
-                ' requested as the active one.
+                ' requested for closing (ActiveWindowProvider.WindowToClose, which the main loop closes).
                 Case Keys.Escape
                     If App.DeviceStatus.CalibrationTools.IsLocked Or App.DeviceStatus.CalibrationTools.IsRunning Then
                         App.DeviceStatus.CalibrationTools.ResetUpdateState()
                     ElseIf HasEnabledWriters() Then
                         DisableOtherEditors(Nothing, Nothing, False)
                     Else
-                        ActiveWindowProvider.RequestedWindowIndex = FormIndex
+                        ActiveWindowProvider.WindowToClose = FormIndex
                     End If
 
                 Case Keys.Delete
@@ -346,11 +346,11 @@ Namespace VEAXKUri1SumupvQThgK
 
         Public Sub LogChildFormBounds()
             If Not MelriZaCommonModule.FormStates(FormIndex).RealChild Then
-                AppContext.AppContext.DisplayWindowsCoord()
+                AppContext.AppContext.ClearStatusText()
             Else
                 ' Logs corners and size. Left 10, Top 20, Width 300, Height 200 gives x1 10, y1
                 ' 20, x2 310, y2 220, dx 300, dy 200.
-                AppContext.AppContext.ShowWindowCoords(" x1: " & CType(ChildForm, MelriZa.ChildForm_NATIVE).Left.ToString & " y1: " & CType(ChildForm, MelriZa.ChildForm_NATIVE).Top.ToString & " x2: " & (CType(ChildForm, MelriZa.ChildForm_NATIVE).Left + CType(ChildForm, MelriZa.ChildForm_NATIVE).Width).ToString & " y2: " & (CType(ChildForm, MelriZa.ChildForm_NATIVE).Top + CType(ChildForm, MelriZa.ChildForm_NATIVE).Height).ToString & " dx: " & CType(ChildForm, MelriZa.ChildForm_NATIVE).Width.ToString & " dy: " & CType(ChildForm, MelriZa.ChildForm_NATIVE).Height.ToString)
+                AppContext.AppContext.SetStatusText(" x1: " & CType(ChildForm, MelriZa.ChildForm_NATIVE).Left.ToString & " y1: " & CType(ChildForm, MelriZa.ChildForm_NATIVE).Top.ToString & " x2: " & (CType(ChildForm, MelriZa.ChildForm_NATIVE).Left + CType(ChildForm, MelriZa.ChildForm_NATIVE).Width).ToString & " y2: " & (CType(ChildForm, MelriZa.ChildForm_NATIVE).Top + CType(ChildForm, MelriZa.ChildForm_NATIVE).Height).ToString & " dx: " & CType(ChildForm, MelriZa.ChildForm_NATIVE).Width.ToString & " dy: " & CType(ChildForm, MelriZa.ChildForm_NATIVE).Height.ToString)
             End If
         End Sub
 
@@ -371,7 +371,7 @@ Namespace VEAXKUri1SumupvQThgK
             _isActive = False
 
             SyncChildBounds()
-            AppContext.AppContext.DisplayWindowsCoord()
+            AppContext.AppContext.ClearStatusText()
 
         End Sub
 

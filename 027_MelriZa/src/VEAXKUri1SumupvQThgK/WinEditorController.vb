@@ -499,7 +499,7 @@ Partial Friend Class DisplayController
         ContentPanel.ToolTip1.ReshowDelay = 500
         ' The label table is reset here too, so entries must be added after this setup.
         ReDim LineConfigs(0)
-        FormTools.FormController.HideForm(False)
+        FormController.HideForm(False)
         MelriZaCommonModule.FormStates(FormIndex).StatoLogEnable_StripChart = False
     End Sub
 

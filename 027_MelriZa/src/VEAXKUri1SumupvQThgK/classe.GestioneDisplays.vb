@@ -158,7 +158,7 @@ Partial Friend Class DisplayController
         End Sub
     Public Sub ResetState(selectFirst As Boolean)
 
-        RefreshPanelsInfoStrip(FormIndex)
+        UpdateDeviceStatusStrip()
 
         CalibrationTools.UpdateCommunicationEnabled(FormIndex)
 
@@ -170,11 +170,11 @@ Partial Friend Class DisplayController
 
         CalibrationTools.RefreshUpdatableState()
 
-        RefreshToolbarState()
+        UpdateUndoRedoMenu()
 
         CalibrationTools.SelectLearnDatabase()
         CalibrationTools.UpdateLearnCheckbox()
-        CalibrationTools.UpdateSaveCheckbox()
+        CalibrationTools.BuildRequestedSamplingRates()
         CalibrationTools.UpdateEngineCheckbox()
         If ResolveKind() <> 0 Then RefreshLayout(False, False)
         FormController.ActiveControl = Nothing
@@ -225,7 +225,7 @@ Partial Friend Class DisplayController
             TryGetControl(newctrl.MyKeyInCollection, created, ctrlw1)
             If created Then
                 ctrlw1.Visible = True
-                CreateOrUpdateControl(False, newctrl, -1, False, True, True)
+                LayoutDisplayControl(False, newctrl, -1, False, True, True)
                 FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
 
 
@@ -286,7 +286,7 @@ Partial Friend Class DisplayController
             TryGetControl(newctrl.MyKeyInCollection, created, ctrlw1)
             If created Then
                 ctrlw1.Visible = True
-                CreateOrUpdateControl(True, newctrl, -1, False, True, True)
+                LayoutDisplayControl(True, newctrl, -1, False, True, True)
                 FormStates(FormIndex).update_controllo_da_vettore_DbDeviceDiverso_Azzeramento()
 
 

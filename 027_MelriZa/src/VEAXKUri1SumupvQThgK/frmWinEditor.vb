@@ -90,7 +90,7 @@ Partial Friend Class DisplayController
             AddHandler Freedom_TextBox.DoubleClick, AddressOf OnTextBoxLeave
             AddHandler Freedom_TextBox.KeyPress, AddressOf OnTextBoxKeyPress
             AddHandler Freedom_TextBox.KeyDown, AddressOf OnCaretKeyDown
-            AddHandler Freedom_TextBox.KeyUp, AddressOf TextBoxOnKeyUp
+            AddHandler Freedom_TextBox.KeyUp, AddressOf OnTextBoxKeyUp
             AddHandler Freedom_TextBox.TextChanged, AddressOf OnTextBoxEnter
             AddHandler Freedom_TextBox.MouseWheel, AddressOf OnSliderMouseWheel
             AddHandler Freedom_TextBox.MouseDown, AddressOf OnTextBoxMiddleClick
@@ -139,7 +139,7 @@ Partial Friend Class DisplayController
             Case 512, 768, 1280
                 'interrogo il flag ElfOriented per vedere se visualizzare o meno lo slider
                 If MyctrlWin.DbMisBasePuro_get() <> "" Then
-                    Dim NFV As Integer = AppContext.AllDevices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(MyctrlWin, AppContext.AllDevices(0).ECTCommObj.DevIDVAR.Item(MyctrlWin.DbMisBasePuro_get()).ElfOriented)
+                    Dim NFV As Integer = AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(MyctrlWin, AppContext.Devices(0).ECTCommObj.DevIDVAR.Item(MyctrlWin.DbMisBasePuro_get()).ElfOriented)
                     Select Case NFV
                         Case 1, 2, 4, 8
                             'visualizzo lo slider, pulsanti e possibilita poteziometro
@@ -165,7 +165,7 @@ Partial Friend Class DisplayController
         ' The per-control or global slider setting can only switch the slider off here, never on.
         If Show_sli Then
             If Not MyctrlWin.CustomSliderManagement Then
-                Show_sli = (UsoSlider = 1)
+                Show_sli = (MelriZaCommonModule.ValueSliderEnabled = 1)
             Else
                 Show_sli = MyctrlWin.SliderEnabled
             End If
@@ -337,14 +337,14 @@ Partial Friend Class DisplayController
                         Case 6
                             KnobController.RecalculateKnobRange(FormIndex, ctrlWin_from_Collection)
                         Case 5
-                            PollingModule.ComputeGaugeScale(FormIndex, ctrlWin_from_Collection)
+                            ApplicationRuntime.PollingModule.ComputeGaugeScale(FormIndex, ctrlWin_from_Collection)
                     End Select
-                    Controllo_tipo_misura_update_MyValueText(True, ctrlWin_from_Collection, -1, False, True, True)
+                    LayoutDisplayControl(True, ctrlWin_from_Collection, -1, False, True, True)
 
 
                     Select Case ctrlWin_from_Collection.tipo
                         Case 11, 13
-                            Select_Pen_Controllo_tipo_misura(ctrlWin_from_Collection, False, Modifica_avvenuta)
+                            RefreshMemoryDump(ctrlWin_from_Collection, False)
                     End Select
 
                     PushRedoState(ctrlWin_from_Collection)
@@ -490,7 +490,7 @@ Partial Friend Class DisplayController
         If IsLocked Then Exit Sub
         If CalibrationTools.IsLocked Then Exit Sub
         If CalibrationTools.IsRunning Then Exit Sub
-        cosavedo_delete_gradient()
+        HideSelectionMarkers()
         If Not HasSelection() Then Exit Sub
 
         Dim MyX_del_rettangolo_dei_controlli_selezionati As Integer
@@ -516,13 +516,13 @@ Partial Friend Class DisplayController
         PendingItems.Clear()
         HideHighlight()
 
-        CoverSelectionResize(MyX_del_rettangolo_dei_controlli_selezionati, MyY_del_rettangolo_dei_controlli_selezionati, MyLarg_del_rettangolo_dei_controlli_selezionati, MyHeig_del_rettangolo_dei_controlli_selezionati)
+        MinLimitsSel(MyX_del_rettangolo_dei_controlli_selezionati, MyY_del_rettangolo_dei_controlli_selezionati, MyLarg_del_rettangolo_dei_controlli_selezionati, MyHeig_del_rettangolo_dei_controlli_selezionati)
 
         For Each ctrlWin As CtrlWinClass In ControlCache(FormIndex).Values
             If ctrlWin.Selected Then
                 'punto di riferimento:  per ogni punto di riferimento
-                ctrlWin.dx_vertice_selezione = ctrlWin.posx - MyX_del_rettangolo_dei_controlli_selezionati * AppContext.UnitadiMisuraAsseX
-                ctrlWin.dy_vertice_selezione = ctrlWin.posy - MyY_del_rettangolo_dei_controlli_selezionati * AppContext.UnitadiMisuraAsseY
+                ctrlWin.dx_vertice_selezione = ctrlWin.posx - MyX_del_rettangolo_dei_controlli_selezionati * AppContext.ScaleX
+                ctrlWin.dy_vertice_selezione = ctrlWin.posy - MyY_del_rettangolo_dei_controlli_selezionati * AppContext.ScaleY
             End If
         Next
 
@@ -561,8 +561,8 @@ Partial Friend Class DisplayController
                     If Not undorefresh Then
                         ' undorefresh leaves positions as they are and records no redo snapshot,
                         ' but an undo snapshot is still pushed above.
-                        ctrlwincfg_temp.posx = ctrlwincfg_temp.dx_vertice_selezione + actionX * AppContext.UnitadiMisuraAsseX
-                        ctrlwincfg_temp.posy = ctrlwincfg_temp.dy_vertice_selezione + actionY * AppContext.UnitadiMisuraAsseY
+                        ctrlwincfg_temp.posx = ctrlwincfg_temp.dx_vertice_selezione + actionX * AppContext.ScaleX
+                        ctrlwincfg_temp.posy = ctrlwincfg_temp.dy_vertice_selezione + actionY * AppContext.ScaleY
                     End If
 
                     Dim ctrl As System.Windows.Forms.Control = New System.Windows.Forms.Control
@@ -572,7 +572,7 @@ Partial Friend Class DisplayController
                         ' Shows the control again, since BeginMoveSelection hid every selected
                         ' control while dragging.
                         ctrl.Visible = True
-                        Controllo_tipo_misura_update_MyValueText(False, ctrlwincfg_temp, CalibrationTools.FlagBits, False, True, True)
+                        LayoutDisplayControl(False, ctrlwincfg_temp, CalibrationTools.FlagBits, False, True, True)
                         If Not undorefresh Then PushRedoState(ctrlwincfg_temp)
                     End If
 
@@ -627,13 +627,13 @@ Partial Friend Class DisplayController
         Dim MyLarg_del_rettangolo_dei_controlli_selezionati As Integer = 0
         Dim MyHeig_del_rettangolo_dei_controlli_selezionati As Integer = 0
 
-        CoverSelectionResize(MyX_del_rettangolo_dei_controlli_selezionati, MyY_del_rettangolo_dei_controlli_selezionati, MyLarg_del_rettangolo_dei_controlli_selezionati, MyHeig_del_rettangolo_dei_controlli_selezionati)
+        MinLimitsSel(MyX_del_rettangolo_dei_controlli_selezionati, MyY_del_rettangolo_dei_controlli_selezionati, MyLarg_del_rettangolo_dei_controlli_selezionati, MyHeig_del_rettangolo_dei_controlli_selezionati)
 
         For Each ctrlWin As CtrlWinClass In ControlCache(FormIndex).Values
             If ctrlWin.Selected Then
                 'punto di riferimento:  per ogni punto di riferimento
-                ctrlWin.dx_vertice_selezione = ctrlWin.posx - MyX_del_rettangolo_dei_controlli_selezionati * AppContext.UnitadiMisuraAsseX
-                ctrlWin.dy_vertice_selezione = ctrlWin.posy - MyY_del_rettangolo_dei_controlli_selezionati * AppContext.UnitadiMisuraAsseY
+                ctrlWin.dx_vertice_selezione = ctrlWin.posx - MyX_del_rettangolo_dei_controlli_selezionati * AppContext.ScaleX
+                ctrlWin.dy_vertice_selezione = ctrlWin.posy - MyY_del_rettangolo_dei_controlli_selezionati * AppContext.ScaleY
             End If
         Next
 

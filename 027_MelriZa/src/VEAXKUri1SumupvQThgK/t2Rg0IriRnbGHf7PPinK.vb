@@ -23,7 +23,7 @@ Namespace VEAXKUri1SumupvQThgK
             ' confirmation message as its argument.
             If StatusLabel.ToolTipText <> "" Then
                 ContentPanel.Cursor = Cursors.WaitCursor
-                AppContext.AppContext.LeftExpandableBar1.Enabled = False
+                AppContext.AppContext.MainForm.FixedScreensExpandableSplitter.Enabled = False
                 MainWindowModule.IsUpdating = False
                 AppContext.AppContext.LockSDI = False
                 PollingModule.WaitForPendingWorker()
@@ -39,7 +39,7 @@ Namespace VEAXKUri1SumupvQThgK
                         ' X, Y and Z1 are outputs of the scan. X is shown in the reset question, Y
                         ' is the device passed to ResetMainDevice, and Z1 chooses between messages
                         ' 302 and 303.
-                        Riuscito = AppContext.AppContext.RemoteDevManagementClass_Back.ScanForDevices2(AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, CalibrationNotifier.GetDisplayManagerWindowName(), AppContext.AppContext.DbSessionID, DeviceId, X, Y, Z1)
+                        Riuscito = New TalvaLor.ECTScanForDevice().ScanForDevices2(AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, CalibrationNotifier.GetDisplayManagerWindowName(), AppContext.AppContext.AlterDeviceMode, DeviceId, X, Y, Z1)
                         ' The lock is released right after the scan, whether it succeeded or not.
                         AppContext.AppContext.Devices(0).ECTCommObj.SCO_Client_UnLockForMe()
                         If Riuscito = False Then
@@ -66,7 +66,7 @@ Namespace VEAXKUri1SumupvQThgK
                 End If
                 AppContext.AppContext.LockSDI = True
                 MainWindowModule.IsUpdating = True
-                AppContext.AppContext.LeftExpandableBar1.Enabled = True
+                AppContext.AppContext.MainForm.FixedScreensExpandableSplitter.Enabled = True
                 ContentPanel.Cursor = Cursors.Default
             End If
         End Sub

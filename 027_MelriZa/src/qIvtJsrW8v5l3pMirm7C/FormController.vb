@@ -75,8 +75,8 @@ Friend Module FormController
         ' when the panel opened.
         wasCommunicating = App.KnobControl.KnobController.IsCommunicating
         If App.KnobControl.KnobController.IsCommunicating Then
-            If App.KnobControl.KnobController.ScanMode = 1 Then
-                B1GLpFrRqhsRiryP1Pjt.PollingModule.RunPeriodicScan()
+            If App.KnobControl.KnobController.ConnectionMode = 1 Then
+                ApplicationRuntime.PollingModule.RunPeriodicScan()
             End If
         End If
 
@@ -97,7 +97,7 @@ Friend Module FormController
         If MelriZaCommonModule.FormStates(gs_index).Modifica_Abilitata = False Then
             MelriZaCommonModule.ItemControllers(gs_index).ToggleEditMode()
         End If
-        ActiveWindowProvider.SelectWindow(gs_index)
+        App.DeviceStatus.CalibrationTools.ActivateWindowByIndex(gs_index)
         MelriZaCommonModule.ItemControllers(gs_index).ShowMoveHandle(False)
         MelriZaCommonModule.IsFormPending = True
         AppContext.AppContext.PropertyController = New frmProperties
@@ -151,8 +151,8 @@ Friend Module FormController
         End If
         If wasCommunicating Then
             wasCommunicating = False
-            If App.KnobControl.KnobController.ScanMode = 1 Then
-                B1GLpFrRqhsRiryP1Pjt.PollingModule.RunPeriodicScan()
+            If App.KnobControl.KnobController.ConnectionMode = 1 Then
+                ApplicationRuntime.PollingModule.RunPeriodicScan()
             End If
         End If
     End Sub
