@@ -12,8 +12,8 @@ Module EngineOnOffVersioning
         Dim mVersion As String = ""
         Dim myKDataSet As DataSet = New DataSet
         Dim m3SharedClass As DorroLio.EvmeLor = AppContext.AppContext.DeviceCatalog
-        Dim mForm As System.Windows.Forms.Form = AppContext.AppContext.MDIParentForm()
-        Dim RemDevInterf As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface = AppContext.AppContext.RemoteDeviceManagementXMLInterface()
+        Dim mForm As System.Windows.Forms.Form = AppContext.AppContext.MainForm
+        Dim RemDevInterf As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface = AppContext.AppContext.RemoteDeviceManager
         Dim mVersionType As DorroLio.EvmeLor.AlterDeviceEnum = AppContext.AppContext.AlterDeviceMode
         Dim mDeviceFullName As String = CalibrationTools.CalibrationSourceGuid
         Dim version As Integer = 0
@@ -86,11 +86,10 @@ Module EngineOnOffVersioning
         ' is resolved. It therefore ends up as it was, whatever the resolving call does to it.
         AddressRegister = AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CalibrationTools.CalibrationSourceName).StaticTableStartAddress
         ' The resolution also returns the byte count, and that count sets both size fields below.
-        myStat.VarAddressAndSize.VarSource.set_FullAddressProperty(MelriZaCommonModule.IsGridVisible, AppContext.AppContext.Devices(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(MelriZaCommonModule.IsGridVisible, CalibrationTools.CalibrationSourceName, "", "", CalibrationTools.CachedKey, NumeroByte))
+        myStat.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible) = AppContext.AppContext.Devices(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(MelriZaCommonModule.IsGridVisible, CalibrationTools.CalibrationSourceName, "", "", CalibrationTools.CachedKey, NumeroByte)
         AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(CalibrationTools.CalibrationSourceName).StaticTableStartAddress = AddressRegister
-        myStat.VarAddressAndSize.VarSource.set_VariableDesignedSize(MelriZaCommonModule.IsGridVisible, NumeroByte)
-        myStat.VarAddressAndSize.VarSource.set_CustomSize(MelriZaCommonModule.IsGridVisible, NumeroByte)
-
+        myStat.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible) = NumeroByte
+        myStat.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = NumeroByte
         Dim mDbMisName As String = ""
         Dim mBaseForm As String = ""
         Dim mCompleteForm As String = ""
@@ -152,7 +151,7 @@ Module EngineOnOffVersioning
         If ActualVersion >= 0 Then
 
             ' Devices whose configuration has no TabEngineOnOff table are left untouched.
-            If AppContext.AppContext.DeviceCatalog.EdbEsisteTabellaFileXML(AppContext.AppContext.RemoteDeviceManagementXMLInterface, CalibrationTools.CalibrationSourceGuid, "TabEngineOnOff") = True Then
+            If AppContext.AppContext.DeviceCatalog.EdbEsisteTabellaFileXML(AppContext.AppContext.RemoteDeviceManager, CalibrationTools.CalibrationSourceGuid, "TabEngineOnOff") = True Then
 
                 Attiva = ReadEngineStatus(ReadError)
 
@@ -160,8 +159,8 @@ Module EngineOnOffVersioning
 
                     Dim myKDataSet As New DataSet
                     Dim m3SharedClass As DorroLio.EvmeLor = AppContext.AppContext.DeviceCatalog
-                    Dim mForm As System.Windows.Forms.Form = AppContext.AppContext.MDIParentForm()
-                    Dim RemDevInterf As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface = AppContext.AppContext.RemoteDeviceManagementXMLInterface()
+                    Dim mForm As System.Windows.Forms.Form = AppContext.AppContext.MainForm
+                    Dim RemDevInterf As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface = AppContext.AppContext.RemoteDeviceManager
                     Dim mVersionType As DorroLio.EvmeLor.AlterDeviceEnum = AppContext.AppContext.AlterDeviceMode
                     Dim mDeviceFullName As String = CalibrationTools.CalibrationSourceGuid
                     Dim version As Integer = 0
@@ -195,10 +194,9 @@ Module EngineOnOffVersioning
                                 myStat.DbMis_set(mDbMisName, mBaseForm, mCompleteForm)
                                 ' The command register is resolved from XA_CommandAddress, not
                                 ' from the status address. Its byte count sizes the writes.
-                                myStat.VarAddressAndSize.VarSource.set_FullAddressProperty(MelriZaCommonModule.IsGridVisible, AppContext.AppContext.Devices(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(MelriZaCommonModule.IsGridVisible, mDbMisBasePuro, "", "", mEngineAddress, NumeroByte))
-                                myStat.VarAddressAndSize.VarSource.set_VariableDesignedSize(MelriZaCommonModule.IsGridVisible, NumeroByte)
-                                myStat.VarAddressAndSize.VarSource.set_CustomSize(MelriZaCommonModule.IsGridVisible, NumeroByte)
-
+                                myStat.VarAddressAndSize.VarSource.FullAddressProperty(MelriZaCommonModule.IsGridVisible) = AppContext.AppContext.Devices(0).ECTCommObj.IndirizzoSToAssolutoDaContenuto(MelriZaCommonModule.IsGridVisible, mDbMisBasePuro, "", "", mEngineAddress, NumeroByte)
+                                myStat.VarAddressAndSize.VarSource.VariableDesignedSize(MelriZaCommonModule.IsGridVisible) = NumeroByte
+                                myStat.VarAddressAndSize.VarSource.CustomSize(MelriZaCommonModule.IsGridVisible) = NumeroByte
                                 ' A status of 1 sends code 19 and a status of 0 sends code 18.
                                 ' Each is followed by the same pause, read-back and clear.
                                 Select Case Attiva
@@ -258,7 +256,7 @@ Module EngineOnOffVersioning
                 Else
 
                     ' mDbMisBasePuro is still empty on this path.
-                    AppContext.AppContext.Devices(0).ECTCommObj.MessaggioProblemaComunicazione(mDbMisBasePuro, AppContext.AppContext.ErrorsToDisplay, MelriZaCommonModule.ThresholdLevel, CalneZa.EvneZa.VoceDiDatabaseMenu(AppContext.AppContext.ErrorsToDisplay, "CommunicationErrorMessages", "DETAILED_ERROR_EngineOnOff", MelriZaCommonModule.OperatorName, Nothing), False)
+                    AppContext.AppContext.Devices(0).ECTCommObj.MessaggioProblemaComunicazione(mDbMisBasePuro, AppContext.AppContext.CommonMenu, MelriZaCommonModule.ThresholdLevel, CalneZa.EvneZa.VoceDiDatabaseMenu(AppContext.AppContext.CommonMenu, "CommunicationErrorMessages", "DETAILED_ERROR_EngineOnOff", MelriZaCommonModule.OperatorName, Nothing), False)
 
                 End If
 

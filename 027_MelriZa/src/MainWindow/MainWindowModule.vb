@@ -124,7 +124,7 @@ Module MainWindowModule
         ' No refresh runs while the asynchronous device list read is busy, or while
         ' OnDeviceListLoaded is handling its completion.
         If PollingModule.UseAsyncReads Then
-            If AppContext.AppContext.MainForm.GetDeviceListWorker().IsBusy Then
+            If AppContext.AppContext.MainForm.DataListBackgroundReader.IsBusy Then
                 Exit Sub
             End If
         End If
@@ -157,7 +157,7 @@ Module MainWindowModule
         If KnobController.RetryPending Then
             KnobController.RetryHandshake()
         End If
-        If PollingModule.SerialRetryPending Then
+        If KnobController.RetryPending Then
             KnobController.RetrySerialHandshake()
         End If
 
@@ -202,8 +202,8 @@ Module MainWindowModule
                 For formIndex As Integer = 0 To maxForm
                     If MelriZaCommonModule.FormStates(formIndex).Loaded Then
                         Select Case MelriZaCommonModule.FormStates(formIndex).Sottomodalita_comunicazione
-                            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_NORMALE, _
-                                DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_TEST
+                            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY, _
+                                DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
                                 ' Normal and test mode windows act only when Index is 1. Only type
                                 ' 6 updatable controls whose CalibrationType equals the request
                                 ' category are affected, which means 1 here.
@@ -265,8 +265,8 @@ Module MainWindowModule
                 For formIndex As Integer = 0 To maxForm
                     If MelriZaCommonModule.FormStates(formIndex).Loaded Then
                         Select Case MelriZaCommonModule.FormStates(formIndex).Sottomodalita_comunicazione
-                            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_NORMALE, _
-                                DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_TEST
+                            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY, _
+                                DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
                                 If ActiveWindowProvider.CalibrationReloadRequest.Index = 1 Then
                                     For Each ctrl As CtrlWinClass In MelriZaCommonModule.ControlCache(formIndex).Values
                                         If ctrl.CtrlAggiornabile Then
@@ -284,7 +284,7 @@ Module MainWindowModule
                                     MelriZaCommonModule.FormStates(formIndex).Base.DescriptorCategory = ActiveWindowProvider.CalibrationReloadRequest.Category Then
                                     MelriZaCommonModule.FormStates(formIndex).Base.DeviceParametersOk = False
                                     MelriZaCommonModule.FormStates(formIndex).Base.Parola_Ok = False
-                                    PollingModule.LoadDeviceParameters(formIndex, AppContext.AppContext.GetDeviceParameterFile(formIndex))
+                                    PollingModule.LoadDeviceParameters(formIndex, AppContext.AppContext.GetDeviceName(formIndex))
                                     For Each arrCtrl As CtrlWinClass In MelriZaCommonModule.ControlCache(formIndex).Values
                                         Select Case arrCtrl.tipo
                                             Case 104, 105
@@ -362,13 +362,13 @@ Module MainWindowModule
         If MelriZaCommonModule.IsSelectedAll = True Then
             MelriZaCommonModule.IsSelectedAll = False
 
-            AppContext.AppContext.RefreshServerState()
+            AppContext.AppContext.RefreshConnectionState()
 
-            AppContext.AppContext.SuspendReadProcessor()
+            AppContext.AppContext.RestartReadProcessor()
         End If
         If MelriZaCommonModule.IsLocked2 = True Then
             MelriZaCommonModule.IsLocked2 = False
-            AppContext.AppContext.RefreshServerState()
+            AppContext.AppContext.RefreshConnectionState()
 
             AppContext.AppContext.RestartReadProcessor()
         End If
@@ -376,12 +376,12 @@ Module MainWindowModule
         If MelriZaCommonModule.IsHidden = True Then
             MelriZaCommonModule.IsHidden = False
 
-            AppContext.AppContext.RefreshServerState()
+            AppContext.AppContext.RefreshConnectionState()
         End If
         If MelriZaCommonModule.IsTimerRunning = True Then
             MelriZaCommonModule.IsTimerRunning = False
-            AppContext.AppContext.RefreshServerState()
-            AppContext.AppContext.ResumeReadProcessor()
+            AppContext.AppContext.RefreshConnectionState()
+            AppContext.AppContext.RestartReadProcessor()
         End If
         ' LeftBound holds the pending connection request: 1 connects, 10 connects with retries
         ' while the main form is disabled, and 2 disconnects. It is set by RequestPotAction and
@@ -397,7 +397,7 @@ Module MainWindowModule
                 If Not AppContext.AppContext.Devices(0).Connected Then
                     PollingModule.ConnectToServer(AppContext.AppContext.Devices(0))
                     CalibrationTools.ApplyLogoAndRefresh(True)
-                    PollingModule.InitializeDevices()
+                    PollingModule.RefreshEnabledDeviceTables()
                     CalibrationTools.NotifyLoadedDevices()
                     If AppContext.AppContext.Devices(0).Connected Then
                         MelriZaCommonModule.IsGridVisible = True
@@ -432,7 +432,7 @@ Module MainWindowModule
                     ' Runs whether the retries succeeded or not; only the grid and edit rights
                     ' depend on the final connection state.
                     CalibrationTools.ApplyLogoAndRefresh(True)
-                    PollingModule.InitializeDevices()
+                    PollingModule.RefreshEnabledDeviceTables()
                     CalibrationTools.NotifyLoadedDevices()
                     If AppContext.AppContext.Devices(0).Connected Then
                         MelriZaCommonModule.IsGridVisible = True
@@ -457,7 +457,7 @@ Module MainWindowModule
                     PollingModule.OnPollTick(True)
                     PollingModule.ForceRefresh = False
                     MelriZaCommonModule.IsGridVisible = False
-                    AppContext.AppContext.SetCommunicationState(4)
+                    AppContext.AppContext.SetCommState(4)
                     AppContext.AppContext.ClearDeviceData()
                     CalibrationTools.ApplyLogoAndRefresh(True)
                     PollingModule.ClearAllWindowLayouts()
@@ -970,7 +970,7 @@ Module MainWindowModule
 
 
         AppContext.AppContext.GridFilterService.Dispose()
-        AppContext.AppContext.DeviceRegistry.Dispose()
+        AppContext.AppContext.DescriptorService.Dispose()
         AppContext.AppContext.DeviceCatalog.Dispose()
 
         ' Remoting is ended before its host is disposed.
@@ -1038,7 +1038,7 @@ Module MainWindowModule
             End If
 
             If e.KeyCode = System.Windows.Forms.Keys.D AndAlso My.Computer.Keyboard.AltKeyDown Then
-                Call ActiveWindowProvider.ShowDebugWindow(sender, Nothing)
+                AppContext.AppContext.MainForm.debugbutton.PerformClick()
             End If
 
             MelriZaCommonModule.MemoryLimit = My.Computer.Clock.TickCount
@@ -1224,7 +1224,7 @@ Module MainWindowModule
 
 
         ' The last opened window is closed before the target window is brought forward.
-        CalibrationTools.CloseWindowByIndex(CalibrationTools.LastOpenedWindowIndex)
+        CalibrationTools.CloseWindowByIndex(CalibrationTools.currentActivePageNO)
 
         Dim iWinC As Integer = b_ccc_local.windowindex
 
@@ -1241,7 +1241,7 @@ Module MainWindowModule
 
         Select Case statoform
 
-            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_NORMALE
+            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY
 
                 MelriZaCommonModule.ItemControllers(iWinC).SelectControl(b_ccc_local)
 
@@ -1257,7 +1257,7 @@ Module MainWindowModule
         ' Asks again until the name passes TabNameIsOK and no existing tab has that name; an empty
         ' name or a skip ends without adding a tab.
         Do
-            strname = MessageBoxHelper.ShowInputDialog(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, 6, dta, "", "", skipflag, False)
+            strname = MessageBoxHelper.ReadInputValue(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, 6, dta, "", "", skipflag, False)
             If strname = "" Or skipflag = True Then
                 Exit Sub
             End If
@@ -1274,7 +1274,7 @@ Module MainWindowModule
 
                 MainTabStrip.Tabs.Add(tab1)
 
-                Call AppContext.AppContext.RegisterTabPage(tab1.Name)
+                Call AppContext.AppContext.AddPageContainer(tab1.Name)
 
                 ' Close buttons are shown only with two or more visible tabs. One user tab plus
                 ' the hidden tab counts as 1, so no close buttons are shown.
@@ -1321,7 +1321,7 @@ Module MainWindowModule
             AddHandler tabAll.DoubleClick, AddressOf OnTabDoubleClick
             MainTabStrip.Tabs.Add(tabAll)
 
-            Call AppContext.AppContext.RegisterTabPage(tabAll.Name)
+            Call AppContext.AppContext.AddPageContainer(tabAll.Name)
 
             MainTabStrip.CloseButtonOnTabsVisible = False
         End If
@@ -1341,7 +1341,7 @@ Module MainWindowModule
         Dim myuctc As UserControlTabContainer = CalibrationTools.FindPageByKey(mySender.Name)
         Dim dta() As String = {}
         Dim skipflag As Boolean
-        Dim strname As String = MessageBoxHelper.ShowInputDialog(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, 7, dta, mySender.Name, "", skipflag, False)
+        Dim strname As String = MessageBoxHelper.ReadInputValue(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, 7, dta, mySender.Name, "", skipflag, False)
         If FileModule.TabNameIsOK(strname) And skipflag = False And strname <> "" Then
 
             mySender.Text = strname
@@ -1628,7 +1628,7 @@ Module MainWindowModule
 
         ' Options and toolbar state are applied however the dialog was closed.
         AppContext.AppContext.ApplyOptions()
-        Call ActiveWindowProvider.ApplyToolbarState(False)
+        Call CalibrationTools.UpdateCommandVisibility()
     End Sub
 
     Public Sub CloseDuplicateWindows()
@@ -1842,5 +1842,9 @@ Module MainWindowModule
     End Function
 
 
+    ''' <summary>While the workspace of the start is loaded the toolbar stays off; frmMDI's Shown turns it on.</summary>
+    Public Sub DisableControl_OnLoadDisplayWorkspace()
+        If Not AppContext.AppContext.FormFirstLoaded Then AppContext.AppContext.MainForm.MainToolStrip.Enabled = False
+    End Sub
 End Module
 End Namespace

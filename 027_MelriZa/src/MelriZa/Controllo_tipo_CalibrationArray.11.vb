@@ -218,7 +218,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 Me, _
                 mObjectDescriptor, _
                 AppContext.AppContext.LanguageData, _
-                AppContext.AppContext.LanguageData, _
+                AppContext.AppContext.CommonMenu, _
                 MelriZaCommonModule.OperatorName, _
                 MelriZaCommonModule.ThresholdLevel, _
                 mArrayContent, _

@@ -379,7 +379,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                                                                     Me,
                                                                     Me.tipo_oggetto_descrittore,
                                                                     AppContext.AppContext.LanguageData,
-                                                                    AppContext.AppContext.LanguageData,
+                                                                    AppContext.AppContext.CommonMenu,
                                                                     MelriZaCommonModule.OperatorName,
                                                                     MelriZaCommonModule.ThresholdLevel,
                                                                     Me.DevVar,

@@ -67,7 +67,7 @@ Public Class clsWindowMessaging
             Case CommonModuleAC.WM_ECTDN_SUSPENDCOMMUNICATION
                 ' Messages whose WParam is this display's own window id are ignored, and only
                 ' LParam 1 sets the flag.
-                If Not (m.WParam.ToInt32() = Me.Handle.ToInt32()) Then
+                If Not (m.WParam.ToInt32() = MelriZa.StartupModule.ApplicationID) Then
                     If m.LParam.ToInt32() = 1 Then
                         'TO AVOID RECURSIVE CALL
                         MelriZaCommonModule.IsLoaded = True
@@ -79,7 +79,7 @@ Public Class clsWindowMessaging
             Case CommonModuleAC.WM_ECTDN_RESUMECOMMUNICATION
                 ' Same filter as suspend: the display's own id is skipped and only LParam 1 clears
                 ' the flag.
-                If Not (m.WParam.ToInt32() = Me.Handle.ToInt32()) Then
+                If Not (m.WParam.ToInt32() = MelriZa.StartupModule.ApplicationID) Then
                     If m.LParam.ToInt32() = 1 Then
                         'TO AVOID RECURSIVE CALL
                         MelriZaCommonModule.IsLoaded = False
@@ -153,11 +153,11 @@ Public Class clsWindowMessaging
                 MelriZaCommonModule.IsImporting = True
             Case CommonModuleAC.WM_ECTDN_RELOAD_DEVICE
                 'ETECT4-703
-                MelriZaCommonModule.ReloadAllRequested = True
+                MelriZaCommonModule.IsPrintPreview = True
                 'ETECT4-703
 
             Case CommonModuleAC.WM_ECTDN_CLOSE
-                AppContext.AppContext.MainForm.propertyFormMainNumber.Enabled = True
+                AppContext.AppContext.MainForm.MainToolStrip.Enabled = True
 
             Case CommonModuleAC.WM_ECTDN_NOTIFY_REQUEST
                 'avvisa quando sta per chiudere e esistono impianti da preservare: qua si va a controllare se anche gli altri display sono tutti pronti e fare o meno il close

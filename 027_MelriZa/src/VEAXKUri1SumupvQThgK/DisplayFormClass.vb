@@ -250,7 +250,7 @@ Namespace VEAXKUri1SumupvQThgK
 
                     Dim file_da_leggere As String = MelriZaCommonModule.FormStates(IdxWin).Base.DeviceCompleFileName_full
 
-                    Dim myECTLimitClass As New TalvaLor.ECTLimitsClass(AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.GridFilterService, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName)
+                    Dim myECTLimitClass As New TalvaLor.ECTLimitsClass(AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.GridFilterService, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName)
                     If myECTLimitClass.Leggi_valori_formula_on_line(CType(AppContext.AppContext.MainForm, System.Windows.Forms.Form).Text, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), myform, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, file_da_leggere, 1, Dictionary_Variabili_da_Formula) = True Then
                         Error_on_formula = True
                     End If
@@ -356,9 +356,9 @@ Namespace VEAXKUri1SumupvQThgK
             MainWindow.MainWindowModule.IsUpdating = False
 
             Dim il_main_root_rstate As Boolean
-            il_main_root_rstate = AppContext.AppContext.MainForm.RootTabContainer().Enabled
+            il_main_root_rstate = AppContext.AppContext.MainForm.PagesTabStrip.Enabled
 
-            AppContext.AppContext.MainForm.RootTabContainer().Enabled = False
+            AppContext.AppContext.MainForm.PagesTabStrip.Enabled = False
 
             If ResolveKind() = App.DeviceStatus.CalibrationTools.LoadStatus.HorizontalView Then
                 ' la visualizzazione è in orizzontale in multifinestra
@@ -513,7 +513,7 @@ Namespace VEAXKUri1SumupvQThgK
 
             MainWindow.MainWindowModule.IsUpdating = avanzamento_bar
 
-            AppContext.AppContext.MainForm.RootTabContainer().Enabled = il_main_root_rstate
+            AppContext.AppContext.MainForm.PagesTabStrip.Enabled = il_main_root_rstate
 
             found_bar = False
             For Each controlmyformd As System.Windows.Forms.Control In ContentPanel.Controls

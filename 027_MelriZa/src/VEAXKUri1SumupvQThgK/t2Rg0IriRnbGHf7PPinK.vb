@@ -39,7 +39,7 @@ Namespace VEAXKUri1SumupvQThgK
                         ' X, Y and Z1 are outputs of the scan. X is shown in the reset question, Y
                         ' is the device passed to ResetMainDevice, and Z1 chooses between messages
                         ' 302 and 303.
-                        Riuscito = New TalvaLor.ECTScanForDevice().ScanForDevices2(AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, CalibrationNotifier.GetDisplayManagerWindowName(), AppContext.AppContext.AlterDeviceMode, DeviceId, X, Y, Z1)
+                        Riuscito = AppContext.AppContext.DescriptorService.ScanForDevices2(AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, CalibrationNotifier.GetDisplayManagerWindowName(), AppContext.AppContext.AlterDeviceMode, DeviceId, X, Y, Z1)
                         ' The lock is released right after the scan, whether it succeeded or not.
                         AppContext.AppContext.Devices(0).ECTCommObj.SCO_Client_UnLockForMe()
                         If Riuscito = False Then

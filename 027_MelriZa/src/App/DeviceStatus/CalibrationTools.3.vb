@@ -11,7 +11,7 @@ Imports MelriZa
 Imports W7kHE9rWcbWLx9JQ3mTM
 Imports gLW5RSrSGkRMrniuSOLR
 Imports ClientHelpers
-Imports woA5lnrLJgb8DW7wwbYh
+Imports CalneZa.MessageModule
 Namespace App.DeviceStatus
 Partial Module CalibrationTools
 
@@ -71,7 +71,7 @@ Partial Module CalibrationTools
                 Dim sim(0) As String
                 sim(0) = "[" & n.DbMisCompleto_get & "]"
                 Dim risp As MsgBoxResult
-                risp = MessageBoxHelper.ShowLocalizedMessage(CurrentLanguage, MessageTable, MessageTitle, OperatorName, MsgBoxStyle.YesNo, 18, sim)
+                risp = MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, OperatorName, MsgBoxStyle.YesNo, 18, sim)
                 If risp = MsgBoxResult.Yes Then
                     CurrentConfig.ChannelName = ""
                     CurrentConfig.ChannelIndex = 0

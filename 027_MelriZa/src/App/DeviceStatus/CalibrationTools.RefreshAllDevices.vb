@@ -24,7 +24,7 @@ Partial Module CalibrationTools
         Dim ColCanaliNonSonoTUTTe1_elfVarType As Boolean
         Dim ControlloTrovato As Boolean
 
-        FormManagement.FormController.HideForm(True)
+        FormController.HideForm(True)
 
         ApplicationRuntime.PollingModule.ResetCalibrationPassages()
 
@@ -35,18 +35,18 @@ Partial Module CalibrationTools
         ' All three sets of address tables are reset before any window is rebound.
         For nw = 0 To UBound(ApplicationRuntime.PollingModule.DeviceAddressTables)
 
-            ApplicationRuntime.PollingModule.DeviceAddressTables(nw).ResetTable()
+            ApplicationRuntime.PollingModule.DeviceAddressTables(nw).AllocateAddresses()
 
         Next
         For nw = 0 To UBound(ApplicationRuntime.PollingModule.SecondaryAddressTables)
 
-            ApplicationRuntime.PollingModule.SecondaryAddressTables(nw).ResetTable()
+            ApplicationRuntime.PollingModule.SecondaryAddressTables(nw).AllocateAddresses()
 
         Next nw
 
         For nw = 0 To UBound(ApplicationRuntime.PollingModule.TertiaryAddressTables)
 
-            ApplicationRuntime.PollingModule.TertiaryAddressTables(nw).ResetTable()
+            ApplicationRuntime.PollingModule.TertiaryAddressTables(nw).AllocateAddresses()
 
         Next nw
 
@@ -56,7 +56,7 @@ Partial Module CalibrationTools
 
         ' The poll timer stays off from here to the last line, so no tick fires while address
         ' tables and bindings are rebuilt.
-        AppContext.AppContext.PollTimer.Enabled = False
+        MainWindow.MainWindowModule.UpdateTimer.Enabled = False
 
         ' The caller's cursor is kept so it can be put back at the end.
         myCursor = System.Windows.Forms.Cursor.Current
@@ -245,7 +245,7 @@ Partial Module CalibrationTools
                                     MelriZaCommonModule.ItemControllers(j).ReadAllControls("", False)
                                 End If
                                 MelriZaCommonModule.ItemControllers(j).DeselectAll()
-                                FormManagement.FormController.ActiveControl = Nothing
+                                FormController.ActiveControl = Nothing
                                 MelriZaCommonModule.ItemControllers(j).PendingItems.Clear()
                                 MelriZaCommonModule.ItemControllers(j).RefreshSelection(3, False)
 
@@ -664,7 +664,7 @@ Partial Module CalibrationTools
 
                             MelriZaCommonModule.ItemControllers(j).ReadAllControls("", False)
                             MelriZaCommonModule.ItemControllers(j).DeselectAll()
-                            FormManagement.FormController.ActiveControl = Nothing
+                            FormController.ActiveControl = Nothing
                             MelriZaCommonModule.ItemControllers(j).PendingItems.Clear()
                             MelriZaCommonModule.ItemControllers(j).RefreshSelection(3, False)
 
@@ -701,7 +701,7 @@ Partial Module CalibrationTools
         ' The cursor and polling are restored only after every window has been handled.
         Cursor.Current = myCursor
 
-        AppContext.AppContext.PollTimer.Enabled = True
+        MainWindow.MainWindowModule.UpdateTimer.Enabled = True
     End Sub
 End Module
 End Namespace
