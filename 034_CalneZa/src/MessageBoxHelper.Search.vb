@@ -3,7 +3,7 @@ Partial Public Module MessageModule
     Partial Public NotInheritable Class MessageBoxHelper
 
         ''' <summary>True when value lies in first..last, both included.</summary>
-        Public Shared Function IsBetween(ByVal first As UInt64, ByVal value As UInt64, ByVal last As UInt64) As Boolean
+        Public Shared Function IsBetween(ByVal first As Double, ByVal value As Double, ByVal last As Double) As Boolean
             Return value >= first AndAlso value <= last
         End Function
 

@@ -506,25 +506,25 @@ Partial Public Class Controllo_tipo_CalibrationArray
         selectedItem = MenuStrip2d.Items("BUTTON16")
         If DSCM_Module.isSel(selectedItem) Then
             selectedItem = MenuStrip2d.Items("BUTTON16")
-            ToolbarCommands.ToolbarItemCommands.ExecuteItem(selectedItem)
+            HandleMenuButton(selectedItem.Name)
             Exit Sub
         End If
         selectedItem = MenuStrip2d.Items("BUTTON17")
         If DSCM_Module.isSel(selectedItem) Then
             selectedItem = MenuStrip2d.Items("BUTTON16")
-            ToolbarCommands.ToolbarItemCommands.ExecuteItem(selectedItem)
+            HandleMenuButton(selectedItem.Name)
             Exit Sub
         End If
         selectedItem = MenuStrip2d.Items("BUTTON18")
         If DSCM_Module.isSel(selectedItem) Then
             selectedItem = MenuStrip2d.Items("BUTTON18")
-            ToolbarCommands.ToolbarItemCommands.ExecuteItem(selectedItem)
+            HandleMenuButton(selectedItem.Name)
             Exit Sub
         End If
         selectedItem = MenuStrip2d.Items("BUTTON19")
         If DSCM_Module.isSel(selectedItem) Then
             selectedItem = MenuStrip2d.Items("BUTTON18")
-            ToolbarCommands.ToolbarItemCommands.ExecuteItem(selectedItem)
+            HandleMenuButton(selectedItem.Name)
             Exit Sub
         End If
     End Sub

@@ -144,12 +144,12 @@ Partial Public Class frmProperties
         If IsSigned(Locale.CustomConversionANDType) Then
             ' With IoY at 65536, a signed variable spans -32768 to 32767 and an unsigned one spans
             ' 0 to 65535, in raw units.
-            Locale.PotMinStrutturale_ING_scaled = -KnobController.IoY(256, MinBit_number) / 2
+            Locale.PotMinStrutturale_ING_scaled = -KnobController.IntPower(256, MinBit_number) / 2
         End If
 
-        Locale.PotMaxStrutturale_ING_scaled = KnobController.IoY(256, MinBit_number) - 1
+        Locale.PotMaxStrutturale_ING_scaled = KnobController.IntPower(256, MinBit_number) - 1
         If IsSigned(Locale.CustomConversionANDType) Then
-            Locale.PotMaxStrutturale_ING_scaled = (KnobController.IoY(256, MinBit_number) / 2 - 1)
+            Locale.PotMaxStrutturale_ING_scaled = (KnobController.IntPower(256, MinBit_number) / 2 - 1)
         End If
 
         Dim dmin As Double

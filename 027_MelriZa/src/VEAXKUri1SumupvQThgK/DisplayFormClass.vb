@@ -473,7 +473,7 @@ Namespace VEAXKUri1SumupvQThgK
                     For Each ctrl_winclass_a As TalvaLor.CtrlWinClass In MelriZaCommonModule.ControlCache(IdxWin).Values
                         If ctrl_winclass_a.CtrlAggiornabile = True Then
                             If ctrl_winclass_a.OrdineScritturaPerLogStoreEChart = ordine_di_lettura Then
-                                SetupControlAndFormSource(enbable_graf, ctrl_winclass_a, -1, False, True, True)
+                                LayoutDisplayControl(enbable_graf, ctrl_winclass_a, -1, False, True, True)
                                 ' Only the first control with a matching order number is set up.
                                 ' If two controls shared a number, that first one would be set up
                                 ' once per occurrence.
@@ -506,7 +506,7 @@ Namespace VEAXKUri1SumupvQThgK
                             End If
                         End If
 
-                        SetupControlAndFormSource(enbable_graf, ctrl_winclass_a, -1, False, True, True)
+                        LayoutDisplayControl(enbable_graf, ctrl_winclass_a, -1, False, True, True)
                     End If
                 Next
             End If

@@ -38,7 +38,7 @@ Partial Friend Class DisplayController
         Dim ybase As Integer = _dragStartY
         Dim gn As Integer : Dim hw As Integer = 0 : Dim bsize As Integer = 0
         Dim CtrlDefaultDescriptor As String = "", CtrlDefaultDescriptorCategory As String = "", CtrlDefaultDbMisCompleto As String = "", CtrlDefaultDeviceCompleFileName_full As String = ""
-        GetControlCtrlDefault(CtrlDefaultDescriptor, CtrlDefaultDescriptorCategory, CtrlDefaultDbMisCompleto, CtrlDefaultDeviceCompleFileName_full)
+        GetMeasureDatabaseNames(CtrlDefaultDescriptor, CtrlDefaultDescriptorCategory, CtrlDefaultDbMisCompleto, CtrlDefaultDeviceCompleFileName_full)
         Dim AddresBaseCompleteListChanged As Boolean = False
         Dim CorForm2 As Boolean = False
         Dim found As Boolean = False
@@ -62,10 +62,10 @@ Partial Friend Class DisplayController
                 cCt.CtrlAggiornabile = True : MelriZaCommonModule.ControlCache(FormIndex).Add(cCt.ID, cCt) : BuildControl(cCt)
 
                 Dim acc As Boolean = True : Dim lingr As Integer = -1 : Dim addallgrid As Boolean = False
-                AggiungiAllaGriglia(acc, cCt, lingr, addallgrid, True, True)
+                LayoutDisplayControl(acc, cCt, lingr, addallgrid, True, True)
                 ' Every new control is selected, so a batch ends with all of its controls
                 ' selected.
-                PushRedoState(cCt) : cCt.Selected = True : UltimoControlloSelezionato(FormIndex)
+                PushRedoState(cCt) : cCt.Selected = True : CalibrationTools.RenumberControlsOrder(FormIndex)
 
             Case 2, 4, 5
                 MelriZaCommonModule.CurrentConfig.SourceText = CalibrationLoader.StoredText
@@ -131,11 +131,11 @@ Partial Friend Class DisplayController
                             Select Case tipo
                                 Case 5
                                     ' Gauge scaling runs after the control is cached and built.
-                                    PollingModule.ComputeGaugeScale(FormIndex, cCt)
+                                    ApplicationRuntime.PollingModule.ComputeGaugeScale(FormIndex, cCt)
                             End Select
 
                             Dim acc2 As Boolean = True : Dim lingr As Integer = -1 : Dim addallgrid As Boolean = False
-                            AggiungiAllaGriglia(acc2, cCt, lingr, addallgrid, True, True)
+                            LayoutDisplayControl(acc2, cCt, lingr, addallgrid, True, True)
                             ' If the control is not found, Dimmi stays a blank Control with zero
                             ' size. The next element then moves down by only the fixed gap.
                             Dim Dimmi As New Control : TryGetControl(cCt.MyKeyInCollection, CorForm2, Dimmi)
@@ -151,7 +151,7 @@ Partial Friend Class DisplayController
                             If (_dragStartY + Dimmi.Height) > ContentPanel.Height - ChartPane.HeightOfTaskBar() - 0 Then
                                 _dragStartY = ybase : _dragStartX += gn : _dragStartX = CalibrationTools.SnapToNearestEightMultiple(_dragStartX) : gn = 0
                             End If
-                            PushRedoState(cCt) : cCt.Selected = True : UltimoControlloSelezionato(FormIndex)
+                            PushRedoState(cCt) : cCt.Selected = True : CalibrationTools.RenumberControlsOrder(FormIndex)
                             ' Any new log-grid entry triggers the log column rebuild at the end.
                             If LogService.AggiungiAllaGrigliadefgrid(cCt, False, False) Then AddresBaseCompleteListChanged = True
                         Next i
@@ -206,7 +206,7 @@ Partial Friend Class DisplayController
                             KnobController.RecalculateKnobRange(FormIndex, cCt)
 
                             Dim acc2 As Boolean = True : Dim lingr As Integer = -1 : Dim addallgrid As Boolean = False
-                            AggiungiAllaGriglia(acc2, cCt, lingr, addallgrid, True, True)
+                            LayoutDisplayControl(acc2, cCt, lingr, addallgrid, True, True)
                             Dim Dimmi As New Control : TryGetControl(cCt.MyKeyInCollection, CorForm2, Dimmi)
                             If Dimmi.Width > gn Then gn = Dimmi.Width
                             ' Knobs leave a gap of 3 between rows, where other elements leave 1.
@@ -215,7 +215,7 @@ Partial Friend Class DisplayController
                             If (_dragStartY + Dimmi.Height) > ContentPanel.Height - ChartPane.HeightOfTaskBar() - 0 Then
                                 _dragStartY = ybase : _dragStartX += gn : _dragStartX = CalibrationTools.SnapToNearestEightMultiple(_dragStartX) : gn = 0
                             End If
-                            PushRedoState(cCt) : cCt.Selected = True : UltimoControlloSelezionato(FormIndex)
+                            PushRedoState(cCt) : cCt.Selected = True : CalibrationTools.RenumberControlsOrder(FormIndex)
                             If LogService.AggiungiAllaGrigliadefgrid(cCt, False, False) Then AddresBaseCompleteListChanged = True
                         Next i
                     End If
@@ -356,14 +356,14 @@ Partial Friend Class DisplayController
                                 cCt.CalibrationArray_Reset_Layout = True
                                 MelriZaCommonModule.ControlCache(FormIndex).Add(cCt.ID, cCt) : BuildControl(cCt)
                                 Dim acc3 As Boolean = True : Dim lingr As Integer = -1 : Dim addallgrid As Boolean = False
-                                AggiungiAllaGriglia(acc3, cCt, lingr, addallgrid, True, True)
+                                LayoutDisplayControl(acc3, cCt, lingr, addallgrid, True, True)
                                 Dim Dimmi As New Control : TryGetControl(cCt.MyKeyInCollection, CorForm2, Dimmi)
                                 If Dimmi.Width > gn Then gn = Dimmi.Width
                                 ' Calibration lists never wrap into a new column; they keep
                                 ' stacking downward.
                                 _dragStartY = _dragStartY + Dimmi.Height + 1
                                 _dragStartY = CalibrationTools.SnapToNearestEightValue(_dragStartY)
-                                PushRedoState(cCt) : cCt.Selected = True : UltimoControlloSelezionato(FormIndex)
+                                PushRedoState(cCt) : cCt.Selected = True : CalibrationTools.RenumberControlsOrder(FormIndex)
                                 If LogService.AggiungiAllaGrigliadefgrid(cCt, False, False) Then AddresBaseCompleteListChanged = True
                                 ' The calibration entry is built and sent only when the window
                                 ' holds exactly one object.
@@ -446,8 +446,8 @@ Partial Friend Class DisplayController
                         cCt.SamplingType = CType(0, SamplingTypes)
                         cCt.CtrlAggiornabile = True : MelriZaCommonModule.ControlCache(FormIndex).Add(cCt.ID, cCt) : BuildControl(cCt)
                         Dim acc1 As Boolean = True : Dim lingr As Integer = -1 : Dim addallgrid As Boolean = False
-                        AggiungiAllaGriglia(acc1, cCt, lingr, addallgrid, True, True)
-                        PushRedoState(cCt) : cCt.Selected = True : UltimoControlloSelezionato(FormIndex)
+                        LayoutDisplayControl(acc1, cCt, lingr, addallgrid, True, True)
+                        PushRedoState(cCt) : cCt.Selected = True : CalibrationTools.RenumberControlsOrder(FormIndex)
                         If LogService.AggiungiAllaGrigliadefgrid(cCt, False, False) Then AddresBaseCompleteListChanged = True
                     End If
                 Else

@@ -45,8 +45,8 @@ Namespace VEAXKUri1SumupvQThgK
                 ' Ctrl+Z/Y/C run only while editing is enabled. The key still continues into the
                 ' Select below, where it reaches Case Else.
                 If e.KeyCode = Keys.Z AndAlso e.Control Then ReloadAndFocus()
-                If e.KeyCode = Keys.Y AndAlso e.Control Then RedoChange()
-                If e.KeyCode = Keys.C AndAlso e.Control Then CopySelection()
+                If e.KeyCode = Keys.Y AndAlso e.Control Then Redo()
+                If e.KeyCode = Keys.C AndAlso e.Control Then BeginResizeSelection()
             End If
 
             Select Case e.KeyCode
@@ -54,14 +54,14 @@ Namespace VEAXKUri1SumupvQThgK
 
                 ' Escape works in priority order. A locked or running calibration is reset first.
                 ' Otherwise open writers are disabled. Only when neither applies is this window
-                ' requested as the active one.
+                ' requested for closing (ActiveWindowProvider.WindowToClose, which the main loop closes).
                 Case Keys.Escape
                     If App.DeviceStatus.CalibrationTools.IsLocked Or App.DeviceStatus.CalibrationTools.IsRunning Then
                         App.DeviceStatus.CalibrationTools.ResetUpdateState()
                     ElseIf HasEnabledWriters() Then
                         DisableOtherEditors(Nothing, Nothing, False)
                     Else
-                        ActiveWindowProvider.RequestedWindowIndex = FormIndex
+                        ActiveWindowProvider.WindowToClose = FormIndex
                     End If
 
                 Case Keys.Delete
