@@ -189,7 +189,7 @@ Module WorkspaceModule
         'Contenuto finestre grafiche / carattere
         For intCounter As Integer = 0 To UBound(MelriZaCommonModule.FormStates, 1)
             If MelriZaCommonModule.FormStates(intCounter).Loaded Then
-                If MelriZaCommonModule.ItemControllers(intCounter).IsOpen Then
+                If MelriZaCommonModule.ItemControllers(intCounter).Shown Then
                     Select Case MelriZaCommonModule.FormStates(intCounter).Sottomodalita_comunicazione
                         Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY, _
                             DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
@@ -842,7 +842,7 @@ Module WorkspaceModule
         Dim MaxSubScreensIndex As Short = UBound(MelriZaCommonModule.FormStates, 1)
         For j As Integer = 0 To MaxSubScreensIndex
             If MelriZaCommonModule.FormStates(j).Loaded Then
-                If MelriZaCommonModule.ItemControllers(j).IsOpen Then
+                If MelriZaCommonModule.ItemControllers(j).Shown Then
                     If MelriZaCommonModule.ItemControllers(j).PageKey = ActiveWindowProvider.GetActivePageKey() Then
                         Dim xBar As DevComponents.DotNetBar.Bar = xUserControlTabContainer.GetBarFromWindowIndex(j)
                         If xBar.Visible = False Then
@@ -850,11 +850,11 @@ Module WorkspaceModule
                             xBar.RecalcLayout()
                             xBar.Refresh()
                             MelriZaCommonModule.ItemControllers(j).Shown = True
-                            MelriZaCommonModule.ItemControllers(j).SetActive(True)
+                            MelriZaCommonModule.ItemControllers(j).Activate()
 
                         Else
                             MelriZaCommonModule.ItemControllers(j).Shown = True
-                            MelriZaCommonModule.ItemControllers(j).SetActive(True)
+                            MelriZaCommonModule.ItemControllers(j).Activate()
 
                         End If
                     Else
@@ -1308,10 +1308,10 @@ Module WorkspaceModule
                                     xBar.RecalcLayout()
                                     xBar.Refresh()
                                     MelriZaCommonModule.ItemControllers(j).Shown = True
-                                    MelriZaCommonModule.ItemControllers(j).SetActive(True)
+                                    MelriZaCommonModule.ItemControllers(j).Activate()
                                 Else
                                     MelriZaCommonModule.ItemControllers(j).Shown = True
-                                    MelriZaCommonModule.ItemControllers(j).SetActive(True)
+                                    MelriZaCommonModule.ItemControllers(j).Activate()
                                 End If
                             Else
                                 MelriZaCommonModule.ItemControllers(j).Shown = True

@@ -662,7 +662,7 @@ Module MainWindowModule
 
                         If cwc.Selected = True Then
                             If cwc.tipo = 6 Then
-                                Call MelriZaCommonModule.ItemControllers(winIndSelectedItem).ExitControlEdit(cwc)
+                                Call MelriZaCommonModule.ItemControllers(winIndSelectedItem).DisableOtherEditors(Nothing, cwc, False)
                                 Exit For
                             End If
                         End If
@@ -674,15 +674,15 @@ Module MainWindowModule
                 ' Guards the index against a controller array that is shorter than the window
                 ' index.
                 If MelriZaCommonModule.ItemControllers.Length > winIndSelectedItem Then
-                    If MelriZaCommonModule.ItemControllers(winIndSelectedItem).HasEditingControl() = True Then
+                    If MelriZaCommonModule.ItemControllers(winIndSelectedItem).EditorsByKey.Count > 0 Then
                         If MelriZaCommonModule.ItemControllers(winIndSelectedItem).ContentPanel.ActiveControl Is Nothing Then
                             Dim f_pot_0 As CtrlWinClass
                             For Each writerEntry As KeyValuePair(Of String, ValueWriterClass) In _
-                            MelriZaCommonModule.ItemControllers(winIndSelectedItem).ValueWriters
+                            MelriZaCommonModule.ItemControllers(winIndSelectedItem).EditorsByKey
                                 Dim cur_keys As String = Convert.ToString(writerEntry.Value.EditFreedomTextBox.Tag)
                                 Dim is_f_pot_0 As Boolean = False
                                 f_pot_0 = CalibrationTools.FindControlByKey(cur_keys, is_f_pot_0)
-                                MelriZaCommonModule.ItemControllers(winIndSelectedItem).ExitControlEdit(f_pot_0)
+                                MelriZaCommonModule.ItemControllers(winIndSelectedItem).DisableOtherEditors(Nothing, f_pot_0, False)
                             Next
                         End If
                     End If
@@ -906,7 +906,7 @@ Module MainWindowModule
                 ' Windows that are not fully loaded are closed only when they are not MDI children
                 ' or not real children; loaded windows are always closed.
                 If MelriZaCommonModule.ItemControllers(Idx).ResolveKind() <> CalibrationTools.LoadStatus.Loaded Then
-                    blnclsException = Not MelriZaCommonModule.ItemControllers(Idx).IsMdiChild() Or Not MelriZaCommonModule.FormStates(Idx).RealChild
+                    blnclsException = Not MelriZaCommonModule.ItemControllers(Idx).HasChildForm() Or Not MelriZaCommonModule.FormStates(Idx).RealChild
                 End If
 
                 If MelriZaCommonModule.ItemControllers(Idx).ResolveKind() = CalibrationTools.LoadStatus.Loaded Or blnclsException = True Then

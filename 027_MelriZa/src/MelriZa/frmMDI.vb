@@ -205,7 +205,7 @@ Public Class frmMDI
                 End If
                 Dim ev As New System.Windows.Forms.KeyEventArgs(key)
 
-                MelriZaCommonModule.ItemControllers(ActiveScreenIndex).AttivaHotKey(Me, ev)
+                MelriZaCommonModule.ItemControllers(ActiveScreenIndex).HandleKeyDown(Me, ev)
 
             End If
         End If

@@ -2290,7 +2290,7 @@ DownloadDone:
 
             Call App.KnobControl.KnobController.RecalculateKnobRange(control.windowindex, control)
             If App.KnobControl.KnobController.IsCommunicating Then
-                If control.PotSliderID = 7 Then MelriZaCommonModule.ItemControllers(control.windowindex).SetPointerValue(control, MelriZaCommonModule.ItemControllers(control.windowindex).GetClampedPointerValue(control))
+                If control.PotSliderID = 7 Then MelriZaCommonModule.ItemControllers(control.windowindex).SetPotValue(control, MelriZaCommonModule.ItemControllers(control.windowindex).GetClampedPointerValue(control))
             End If
 
         End If

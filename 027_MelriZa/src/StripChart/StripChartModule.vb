@@ -2226,7 +2226,7 @@ Namespace StripChart
 
                 CreateChart()
 
-                _windowIndex = _owner.MberTFIBB8a
+                _windowIndex = _owner.FormIndex
 
                 _channelBounds = New ChannelBounds(12) {}
 

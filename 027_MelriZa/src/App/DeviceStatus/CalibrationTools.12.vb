@@ -602,7 +602,7 @@ Partial Module CalibrationTools
             ResetLoadedWindows()
 
             If FlagBits = 1 Then
-                ItemControllers(Offset).ShowGraphsSoloMotori(0, 0, True)
+                ItemControllers(Offset).RefreshCalibrationGraphs()
             End If
         End If
 

@@ -217,7 +217,7 @@ Partial Module CalibrationTools
 
 		MelriZaCommonModule.FormStates(pageIndex).SmoothingLevel = level
 		MainWindow.MainWindowModule.SetSmoothingLevel(level, pageIndex)
-		MelriZaCommonModule.ItemControllers(pageIndex).RedrawChart(True)
+		MelriZaCommonModule.ItemControllers(pageIndex).RefreshCalibrationGraphs()
 
 	End Sub
 

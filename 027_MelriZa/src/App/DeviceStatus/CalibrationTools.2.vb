@@ -1818,7 +1818,7 @@ Partial Module CalibrationTools
         MainWindowModule.ResetProgressValue(MainWindowModule.GetProgressMaximum())
 
         MelriZaCommonModule.ItemControllers(winIndex).SetWindowState(FormWindowState.Normal)
-        MelriZaCommonModule.ItemControllers(winIndex).SetDatabaseName(databaseFile)
+        MelriZaCommonModule.ItemControllers(winIndex).SetTitleSuffix(databaseFile)
 
         ApplyLogoAndRefresh(True)
 
@@ -1832,7 +1832,7 @@ Partial Module CalibrationTools
         MelriZaCommonModule.FormStates(winIndex).FormWineditorPrimoResize = True
         MelriZaCommonModule.ItemControllers(winIndex).SetStatusText("", False)
 
-        MelriZaCommonModule.ItemControllers(winIndex).EnableControls()
+        MelriZaCommonModule.ItemControllers(winIndex).ContentEnabled = True
 
         If MelriZaCommonModule.FormStates(winIndex).QuantitaOggettiFinestra = 0 Or (MelriZaCommonModule.FormStates(winIndex).stato_ultima_win_aperta And MelriZaCommonModule.FormStates(winIndex).ultimo_dtb_aperto = dbPath) Then
             MelriZaCommonModule.FormStates(winIndex).Modifica_Abilitata = True
@@ -1844,7 +1844,7 @@ Partial Module CalibrationTools
 
         If (EditPermissions.CanEdit = False) Or MelriZaCommonModule.FormStates(winIndex).Frozen Then
             If MelriZaCommonModule.FormStates(winIndex).Modifica_Abilitata Then
-                MelriZaCommonModule.ItemControllers(winIndex).EnableEditing()
+                MelriZaCommonModule.ItemControllers(winIndex).ToggleEditMode()
             End If
         End If
 
@@ -1889,14 +1889,14 @@ Partial Module CalibrationTools
         End If
         Select Case MelriZaCommonModule.ItemControllers(winIndex).ResolveKind()
             Case LoadStatus.NotLoaded, LoadStatus.Loading
-                MelriZaCommonModule.ItemControllers(winIndex).UpdateLayout(False, False)
+                MelriZaCommonModule.ItemControllers(winIndex).RefreshLayout(False, False)
         End Select
 
         MelriZaCommonModule.ItemControllers(winIndex).ApplyWindowBounds(startMaximized, winLeft, winTop, winWidth, winHeight, True)
 
         AppContext.AppContext.MainForm.pazienza.Visible = False
 
-        MelriZaCommonModule.ItemControllers(winIndex).UpdateToolbar(False, True)
+        MelriZaCommonModule.ItemControllers(winIndex).UpdateStatusItems()
         MelriZaCommonModule.ItemControllers(winIndex).Modified = MelriZaCommonModule.FormStates(winIndex).StatoDatiModificati
         ' This flag is set only at the very end, and failure paths never set it.
         MelriZaCommonModule.FormStates(winIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = True

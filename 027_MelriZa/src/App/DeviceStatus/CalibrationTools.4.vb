@@ -281,7 +281,7 @@ Partial Module CalibrationTools
             For Each ctrl In ControlCache(window).Values
                 If ctrl.AbilitatoAllaComunicazione Then
                     If ctrl.CtrlAggiornabile Then
-                        indice = ItemControllers(window).CercaCtrlNellaLista(ctrl)
+                        indice = ItemControllers(window).getIndexObj(ctrl)
                         ' -1 means the component has no entry yet. A new entry is added along with
                         ' a matching status-strip item tagged with the base name.
                         If indice = -1 Then

@@ -246,7 +246,7 @@ Namespace App.DeviceStatus
             For Cont As Short = 0 To UBound(MelriZaCommonModule.FormStates)
                 If MelriZaCommonModule.FormStates(Cont).Loaded Then
                     If MelriZaCommonModule.ItemControllers(Cont) IsNot Nothing Then
-                        MelriZaCommonModule.ItemControllers(Cont).OnDevicesLoaded()
+                        MelriZaCommonModule.ItemControllers(Cont).UpdateDeviceStatusStrip()
                     End If
                 End If
             Next

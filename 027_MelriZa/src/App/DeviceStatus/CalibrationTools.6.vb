@@ -39,7 +39,7 @@ Partial Module CalibrationTools
         Dim DatabasePath As String
 
         ' The preview image is taken before anything is copied, and both exports receive it.
-        isSavedCompatibile = MelriZaCommonModule.ItemControllers(theRTD).TryGetPreviewImage(theIntPic)
+        isSavedCompatibile = MelriZaCommonModule.ItemControllers(theRTD).TryCaptureScreen(theIntPic)
 
         saveOnSameDatabase = False
         DBdirectory = Trim(MelriZaCommonModule.FormStates(theRTD).Databasepath)
@@ -265,17 +265,17 @@ Partial Module CalibrationTools
 
         MelriZaCommonModule.ItemControllers(theRTD).RefreshWindow()
 
-        MelriZaCommonModule.ItemControllers(theRTD).SetReadOnlyMode(False)
+        MelriZaCommonModule.ItemControllers(theRTD).ContentEnabled = True
 
         ' Saving onto the same database only clears the modified flag. Otherwise, save-as stores
         ' the new name, folder and file.
         If saveOnSameDatabase Then
-            MelriZaCommonModule.ItemControllers(theRTD).ResetModifiedFlag()
+            MelriZaCommonModule.ItemControllers(theRTD).Modified = False
         Else
             If (saveAs = True) Then
                 MelriZaCommonModule.FormStates(theRTD).DatabaseName = DBfilename
                 MelriZaCommonModule.FormStates(theRTD).Databasepath = DBdirectory
-                MelriZaCommonModule.ItemControllers(theRTD).SetDatabaseFile(fileName)
+                MelriZaCommonModule.ItemControllers(theRTD).SetTitleSuffix(fileName)
             End If
             UpdateCommandVisibility()
         End If

@@ -58,7 +58,7 @@ Partial Module CalibrationTools
             ' Geometry is saved only in the normal window state, so a minimized or maximized
             ' window keeps the last stored position and size. Pixels are converted to twips: at 96
             ' DPI there are 15 twips per pixel, so a Top of 100 px is stored as "1500".
-            If MelriZaCommonModule.ItemControllers(windowIndex).IsWindowStateNormal() Then
+            If MelriZaCommonModule.ItemControllers(windowIndex).GetWindowState() = FormWindowState.Normal Then
                 d_lm.EFIDtbTableRecordSet("Top") = CStr(MelriZaCommonModule.ItemControllers(windowIndex).GetChildTop() * AppContext.AppContext.ScaleY)
                 d_lm.EFIDtbTableRecordSet("Left") = CStr(MelriZaCommonModule.ItemControllers(windowIndex).GetChildLeft() * AppContext.AppContext.ScaleX)
                 d_lm.EFIDtbTableRecordSet("Width") = CStr(MelriZaCommonModule.ItemControllers(windowIndex).GetChildWidth() * AppContext.AppContext.ScaleX)

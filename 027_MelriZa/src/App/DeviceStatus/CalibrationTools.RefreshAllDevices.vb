@@ -281,7 +281,7 @@ Partial Module CalibrationTools
 
                                 BuildCalibrationEntry(j)
 
-                                MelriZaCommonModule.ItemControllers(j).ReloadCalibrationLayout()
+                                MelriZaCommonModule.ItemControllers(j).ArrangeCalibrationItems()
 
                             End If
 

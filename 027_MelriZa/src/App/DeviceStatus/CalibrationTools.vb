@@ -973,7 +973,7 @@ Partial Module CalibrationTools
                             False,
                             realChild) Then
 
-            ItemControllers(newFormIndex).InitializeAfterCreation()
+            ItemControllers(newFormIndex).ResetState(False)
 
         End If
 
@@ -1005,9 +1005,9 @@ Partial Module CalibrationTools
                         tmpctrlwin.Selected = True
                     Next
                 End If
-                ItemControllers(newFormIndex).DeleteSelectedItems()
-                ItemControllers(newFormIndex).Deselect_All_In_Win_Without_Check_And_Without_Update_Gauges(True)
-                ItemControllers(newFormIndex).FileClose()
+                ItemControllers(newFormIndex).RemoveSelectedControls()
+                ItemControllers(newFormIndex).DeselectAll()
+                ItemControllers(newFormIndex).CloseWindow()
                 '
                 ' Lo stato viene messo non modificato prima di uscire
                 '
@@ -1063,8 +1063,8 @@ Partial Module CalibrationTools
                             tmpctrlwin.Selected = True
                         Next
                     End If
-                    ItemControllers(newFormIndex).DeleteSelectedItems()
-                    ItemControllers(newFormIndex).FileClose()
+                    ItemControllers(newFormIndex).RemoveSelectedControls()
+                    ItemControllers(newFormIndex).CloseWindow()
                     FormStates(newFormIndex).StatoDatiModificati = False
                     FormStates(newFormIndex).Loaded = False
                     GoTo uscita_da_crea_win
@@ -1086,7 +1086,7 @@ Partial Module CalibrationTools
         MainWindow.MainWindowModule.ResetProgressValue(MainWindow.MainWindowModule.GetProgressMaximum())
 
         ItemControllers(newFormIndex).SetWindowState(FormWindowState.Normal)
-        ItemControllers(newFormIndex).SetDatabasePath(fullPath)
+        ItemControllers(newFormIndex).SetTitleSuffix(fullPath)
 
         ApplyLogoAndRefresh(True)
 
@@ -1103,7 +1103,7 @@ Partial Module CalibrationTools
         ' Aggiorna l'immagine visualizzata
         '
         If IsGridVisible Then
-            ItemControllers(newFormIndex).UpdateMdiWinEditImage("", False)
+            ItemControllers(newFormIndex).UpdateBackground()
         End If
 
         '
@@ -1124,7 +1124,7 @@ Partial Module CalibrationTools
                 '
                 ' Mette nello stato in cui il valore del punto lampeggiante è quello attuale
                 '
-                ItemControllers(newFormIndex).Minima_Variazione_Nodo_Lampeggiante()
+                ItemControllers(newFormIndex).RefreshCalibrationGraphs()
             End If
         End If
 
@@ -1156,7 +1156,7 @@ Partial Module CalibrationTools
         If Not FormStates(newFormIndex).Frozen And ItemControllers(newFormIndex).SchedaPrincipaleSbloccaCaricaLetturaValori(True, False) Then
         End If
 
-        ItemControllers(newFormIndex).AggiornamentoStatoModificatoDaControlliTimer(FormStates(newFormIndex).StatoDatiModificati)
+        ItemControllers(newFormIndex).Modified = FormStates(newFormIndex).StatoDatiModificati
 
         ' This flag is set only when every step has succeeded.
         FormStates(newFormIndex).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = True
@@ -1168,7 +1168,7 @@ Partial Module CalibrationTools
 
         DisplayWorkspace.WorkspaceModule.BuildExportWorkspace()
         BuildCalibrationEntry(newFormIndex)
-        ItemControllers(newFormIndex).SetWinResize()
+        ItemControllers(newFormIndex).SyncChildBounds()
 uscita_da_crea_win:
         UpdateCommandVisibility()
         If Path.GetExtension(WinIniDtbFilePath).ToUpper = ".WDB" Then

@@ -278,7 +278,7 @@ ErrorHandler:
         End If
 
 
-        Dim ValoreBinarioIniziale As Double = ItemControllers(ctrldatacode.windowindex).GetKnobMax(ctrldatacode) - ItemControllers(ctrldatacode.windowindex).GetKnobMin(ctrldatacode)
+        Dim ValoreBinarioIniziale As Double = ItemControllers(ctrldatacode.windowindex).GetMaxLimit(ctrldatacode) - ItemControllers(ctrldatacode.windowindex).GetMinLimit(ctrldatacode)
 
         ' Slider 7 takes its value from the last stored string while communicating. "NONE" marks
         ' no value, and Val parses only the leading number.
@@ -335,7 +335,7 @@ ErrorHandler:
         Dim FFF As Long = FF
         ' The value is pushed to the control only while communicating. The read above still
         ' happens either way.
-        If IsCommunicating Then ItemControllers(ctrldatacode.windowindex).SetKnobRawValue(ctrldatacode, FFF)
+        If IsCommunicating Then ItemControllers(ctrldatacode.windowindex).SetPotValue(ctrldatacode, FFF)
 
     End Sub
 
@@ -468,8 +468,8 @@ ErrorHandler:
         Dim xxx2 As Double
 
         ComputeKnobStep(b, e, xxx1, xxx2)
-        ItemControllers(b).SetKnobOrigin(e, xxx1)
-        ItemControllers(b).SetKnobStep(e, xxx2)
+        ItemControllers(b).SetPointerSnapInterval(e, xxx1)
+        ItemControllers(b).SetMinorTickInterval(e, xxx2)
     End Sub
 
 
@@ -493,7 +493,7 @@ ErrorHandler:
         'intervallo in counts
         Dim XXXnei_varlocale_in3a1 As Double = (xxxNEI_C_in3 - xxxNEI_C_in1)
 
-        ItemControllers(b).SetKnobLimits(e, xxxNEI_C_in1, xxxNEI_C_in3)
+        ItemControllers(b).SetPotRange(e, xxxNEI_C_in1, xxxNEI_C_in3)
 
         'intervallo in ingegneria
         stepSize = CInt((xxxNEI_C_in3 - xxxNEI_C_in1) / 16)
