@@ -7,5 +7,10 @@ Namespace MelriZa
 Public Module RuntimeOptions
     Public LOG_SAVE_CUSTOM As Boolean
     Public CancellaChannelsTagNotInRecording As Boolean
+
+    ''' <summary>The developer's mode: the main window's debug command is shown.</summary>
+    Public Sub ActivateProgrammerMode()
+        AppContext.AppContext.MainForm.debugbutton.Visible = True
+    End Sub
 End Module
 End Namespace

@@ -35,8 +35,8 @@ Public Class frmSetCom
         Next
         ' Hiding the advanced serial group does not stop its values from being loaded here and
         ' saved on OK.
-        If Not AppConfig.EnableAdvancedSerialSettings Then f6.Visible = False
-        If AppConfig.EnableProgrammerMode Then RuntimeOptions.ActivateProgrammerMode()
+        If Not MelriZaCommonModule.EnableAdvancedSerialSettings Then f6.Visible = False
+        If MelriZaCommonModule.EnableProgrammerMode Then RuntimeOptions.ActivateProgrammerMode()
         Gestione_frmSetCom_LOAD_FRMSETCOM()
         FormCaricato = True
     End Sub

@@ -126,7 +126,7 @@ Partial Friend Class DisplayController
                                     If (LeggiPot = False) Then
                                         ' If the knob cannot be read, the value falls back to the
                                         ' clamped pointer position.
-                                        KnobController.FlagPotenziometriLetturaIniziale_GetFalse(CtrlMsg)
+                                        KnobController.RefreshKnobValue(CtrlMsg)
                                         dblVAlore = GetClampedPointerValue(CtrlMsg)
                                     Else
                                         ' dblValoreConv still holds the largest raw value for
@@ -676,7 +676,7 @@ Partial Friend Class DisplayController
         Next
 
         If MelriZaCommonModule.FormStates(CInt(FormIndex)).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then
-            If PollingModule.ScanStage = 2 Then ChartPane.GiveMeStripChartValues()
+            If PollingModule.ScanStage = 2 Then ChartPane.AppendDataPoints()
         End If
 
     End Sub

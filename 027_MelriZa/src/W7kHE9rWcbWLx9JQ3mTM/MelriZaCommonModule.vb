@@ -566,6 +566,16 @@ Partial Friend Module MelriZaCommonModule
 
     ''' <summary>The page of the fixed area (the main window's left panel): windows opened with no page name go there.</summary>
     Public FixedScreensContainer As New UserControlTabContainer With {.PageKey = "", .Dock = DockStyle.Fill}
+    ''' <summary>The options form shows the advanced serial settings; off by default.</summary>
+    Public EnableAdvancedSerialSettings As Boolean
+    ''' <summary>The developer's mode (run under a debugger): the options form shows the debug command.</summary>
+    Public EnableProgrammerMode As Boolean = CalneZa.CommonModuleAC.CheckDev()
+
+    ''' <summary>The pages open now; the docked-tabs option is changed only with none.</summary>
+    Public Function EnableTab1000() As Integer
+        If FormStates Is Nothing Then Return 0
+        Return App.DeviceStatus.CalibrationTools.CountLoadedDatabases()
+    End Function
 End Module
 ''' <summary>What MelriZaCommonModule.TimerIntervalMs holds for a calibration array: Connected (0) writes each change to the ECU at once.</summary>
 Public Enum OperationMode

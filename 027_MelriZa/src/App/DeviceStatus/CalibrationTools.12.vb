@@ -106,11 +106,11 @@ Partial Module CalibrationTools
         Dim ChannelDb As String = ""
 
         Select Case ctrlWin.tipo
-            ' Operation controls are always refreshed by Aggiorna_operation and skip all the
+            ' Operation controls are always refreshed by their window (OnControlChanged) and skip all the
             ' channel handling below.
             Case Costanti.CST_CTRL_OPERATION
                 'potrebbero essere cambiati i default, tanto li devo aggiornare in ogni caso
-                ShowMessage.Aggiorna_operation(ctrlWin)
+                ItemControllers(ctrlWin.windowindex).OnControlChanged(ctrlWin)
                 Exit Sub
             Case Else
         End Select
