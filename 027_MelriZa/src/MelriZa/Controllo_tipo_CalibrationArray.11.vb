@@ -216,7 +216,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 AppContext.AppContext.Devices(0).ECTCommObj, _
                 AppContext.AppContext.DeviceCatalog, _
                 Me, _
-                mObjectDescriptor, _
+                tipo_oggetto_descrittore, _
                 AppContext.AppContext.LanguageData, _
                 AppContext.AppContext.CommonMenu, _
                 MelriZaCommonModule.OperatorName, _
@@ -229,8 +229,8 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 HeaderHeight, _
                 GetRowCount2(), _
                 GetColumnCount2(), _
-                mObjectDescriptor.Bp2Count, _
-                mObjectDescriptor.Bp1Count, _
+                tipo_oggetto_descrittore.Bp2Count, _
+                tipo_oggetto_descrittore.Bp1Count, _
                 IsRefreshing, _
                 MelriZaCommonModule.NextIndex, _
                 MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio _
@@ -469,7 +469,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             Exit Sub
         End If
 
-        AggiornaPorporzioniGrafico3d(False)
+        Chart3D_aggiorna_grafico3d(False)
 
     End Sub
 
@@ -621,7 +621,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                             ChartVar_animated_2D_BP_Val = ChartVar_animated_pre_R_BP_Val
                         End If
                 End Select
-                AggiornaCursoreAnimato2D(bpindex, Dato, ReferenceChannel.MinEdit, ReferenceChannel.MaxEdit)
+                Aggiorna_grafico_working_point(bpindex, Dato, ReferenceChannel.MinEdit, ReferenceChannel.MaxEdit)
             End If
 
             ' After a good reading the "no" marker is cleared to an empty string.

@@ -393,10 +393,10 @@ Partial Public Class Controllo_tipo_CalibrationArray
             changed_array = _dataModified
 
             AppContext.AppContext.GridFilterService.InizializzaDati(0, FormStates(_currentIndex).Base, _
-                                                                      ArrayOfModifiedBytes, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, oggettoInModifica, AppContext.AppContext.LanguageData, _
+                                                                      ArrayOfModifiedBytes, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, tipo_oggetto_descrittore, AppContext.AppContext.LanguageData, _
                                                                       AppContext.AppContext.LanguageData, OperatorName, CInt(ThresholdLevel), VETTORE_VISUALIZZATO, vettore_taratura_convertito, _
                                                                       changed_array, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, _
-                                                                      HeaderHeight, GetRowCount2(), GetColumnCount2(), oggettoInModifica.Bp2Count, oggettoInModifica.Bp1Count, IsRefreshing, NextIndex, FormStates(_currentIndex).CalibrazionePassaggio)
+                                                                      HeaderHeight, GetRowCount2(), GetColumnCount2(), tipo_oggetto_descrittore.Bp2Count, tipo_oggetto_descrittore.Bp1Count, IsRefreshing, NextIndex, FormStates(_currentIndex).CalibrazionePassaggio)
 
             AppContext.AppContext.GridFilterService.Annulla_modifiche_ARRAY()
 

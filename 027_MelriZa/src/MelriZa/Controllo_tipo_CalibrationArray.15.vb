@@ -70,7 +70,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
             ' InizializzaDati must run before Vettore_immutato and the device write, which work on
             ' the data loaded here.
-            AppContext.AppContext.GridFilterService.InizializzaDati(0, MelriZaCommonModule.FormStates(_currentIndex).Base, vettoreModifiche, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, _descriptor, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MelriZaCommonModule.ThresholdLevel, _arrayContent, tabellaOUT, BooleanaModificaPC, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, Me.GetRowCount2(), Me.GetColumnCount2(), _descriptor.Bp2Count, _descriptor.Bp1Count, IsRefreshing, MelriZaCommonModule.NextIndex, MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio)
+            AppContext.AppContext.GridFilterService.InizializzaDati(0, MelriZaCommonModule.FormStates(_currentIndex).Base, vettoreModifiche, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, tipo_oggetto_descrittore, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MelriZaCommonModule.ThresholdLevel, _arrayContent, tabellaOUT, BooleanaModificaPC, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, Me.GetRowCount2(), Me.GetColumnCount2(), tipo_oggetto_descrittore.Bp2Count, tipo_oggetto_descrittore.Bp1Count, IsRefreshing, MelriZaCommonModule.NextIndex, MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio)
             Dim OperazioniSuSpecificheParti As Boolean = False
 
 
@@ -248,7 +248,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                         BooleanaModificaPC = _dataModified
 
 
-                        AppContext.AppContext.GridFilterService.InizializzaDati(0, MelriZaCommonModule.FormStates(_currentIndex).Base, vettoreModifiche, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, _descriptor, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MelriZaCommonModule.ThresholdLevel, _arrayContent, tabellaOUT, BooleanaModificaPC, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, Me.GetRowCount2(), Me.GetColumnCount2(), _descriptor.Bp2Count, _descriptor.Bp1Count, IsRefreshing, MelriZaCommonModule.NextIndex, MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio)
+                        AppContext.AppContext.GridFilterService.InizializzaDati(0, MelriZaCommonModule.FormStates(_currentIndex).Base, vettoreModifiche, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, Me, tipo_oggetto_descrittore, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MelriZaCommonModule.ThresholdLevel, _arrayContent, tabellaOUT, BooleanaModificaPC, AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(MelriZaCommonModule.FormStates(_currentIndex).Base.Devicename).LSBMSB, PendingCount, HeaderHeight, Me.GetRowCount2(), Me.GetColumnCount2(), tipo_oggetto_descrittore.Bp2Count, tipo_oggetto_descrittore.Bp1Count, IsRefreshing, MelriZaCommonModule.NextIndex, MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio)
 
 
                         ' Data are read back and DopoModificaSu_Grid_New runs only when the filter
@@ -390,7 +390,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
         Dim CONVERTER_di_decodifica_in_ingegneristico As New ScaleConverter
         CONVERTER_di_decodifica_in_ingegneristico = MelriZaCommonModule.FormStates(_currentIndex).CalibrationArrayElementScalingVObject.Clone()
-        With _descriptor
+        With tipo_oggetto_descrittore
             ' Converting to binary and back snaps the typed value to what BytesSingolaVar bytes
             ' with this sign can hold. The control then shows exactly the value that will go to
             ' memory.
@@ -433,7 +433,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
         Dim CONVERTER_di_decodifica_in_ingegneristico As New ScaleConverter
         CONVERTER_di_decodifica_in_ingegneristico = MelriZaCommonModule.FormStates(_currentIndex).CalibrationArrayElementScalingVObject.Clone()
-        With _descriptor
+        With tipo_oggetto_descrittore
             l = CONVERTER_di_decodifica_in_ingegneristico.Ingtobin_X(Valid, .BytesSingolaVar, .Signed, False)
             Valid = CONVERTER_di_decodifica_in_ingegneristico.Bintoing_X(l, .BytesSingolaVar, .Signed)
         End With
@@ -517,32 +517,32 @@ Partial Public Class Controllo_tipo_CalibrationArray
     ''' </summary>
     Public Sub CaricaParametriDiModificaInEditParameters()
 
-        AbsCheckBox.Checked = Not (_descriptor.PercentChange)
-        PercCheckBox.Checked = _descriptor.PercentChange
+        AbsCheckBox.Checked = Not (tipo_oggetto_descrittore.PercentChange)
+        PercCheckBox.Checked = tipo_oggetto_descrittore.PercentChange
 
-        AbsIncDI.Value = _descriptor.IncrementoIngBase
+        AbsIncDI.Value = tipo_oggetto_descrittore.IncrementoIngBase
         ' MinValue equals Increment, so a step can never go below the smallest step. Snapped
         ' values are whole multiples of it.
-        AbsIncDI.Increment = _descriptor.IncrementoIngMinimo
-        AbsIncDI.MinValue = _descriptor.IncrementoIngMinimo
+        AbsIncDI.Increment = tipo_oggetto_descrittore.IncrementoIngMinimo
+        AbsIncDI.MinValue = tipo_oggetto_descrittore.IncrementoIngMinimo
         ' Shows up to four decimals without trailing zeros.
         AbsIncDI.DisplayFormat = "0.####"
 
-        AbsShiftIncDI.Value = _descriptor.IncrementoIngShift
-        AbsShiftIncDI.Increment = _descriptor.IncrementoIngMinimo
-        AbsShiftIncDI.MinValue = _descriptor.IncrementoIngMinimo
+        AbsShiftIncDI.Value = tipo_oggetto_descrittore.IncrementoIngShift
+        AbsShiftIncDI.Increment = tipo_oggetto_descrittore.IncrementoIngMinimo
+        AbsShiftIncDI.MinValue = tipo_oggetto_descrittore.IncrementoIngMinimo
         AbsShiftIncDI.DisplayFormat = "0.####"
 
-        PercDI.Value = _descriptor.IncrementoPercBase
-        PercDI.Increment = _descriptor.IncrementoPercMinimo
-        PercDI.MinValue = _descriptor.IncrementoPercMinimo
+        PercDI.Value = tipo_oggetto_descrittore.IncrementoPercBase
+        PercDI.Increment = tipo_oggetto_descrittore.IncrementoPercMinimo
+        PercDI.MinValue = tipo_oggetto_descrittore.IncrementoPercMinimo
         ' A percentage step is capped at 100.
         PercDI.MaxValue = 100
         PercDI.DisplayFormat = "0.####"
 
-        PercShiftDI.Value = _descriptor.IncrementoPercShift
-        PercShiftDI.Increment = _descriptor.IncrementoPercMinimo
-        PercShiftDI.MinValue = _descriptor.IncrementoPercMinimo
+        PercShiftDI.Value = tipo_oggetto_descrittore.IncrementoPercShift
+        PercShiftDI.Increment = tipo_oggetto_descrittore.IncrementoPercMinimo
+        PercShiftDI.MinValue = tipo_oggetto_descrittore.IncrementoPercMinimo
         PercShiftDI.MaxValue = 100
         PercShiftDI.DisplayFormat = "0.####"
 

@@ -41,12 +41,12 @@ Partial Public Class Controllo_tipo_CalibrationArray
         Dim min_ As Double = Double.MaxValue
         Dim max_ As Double = Double.MinValue
 
-        Select Case curArray.tipondim
+        Select Case tipo_oggetto_descrittore.tipondim
             Case 1, 2 ' arraymonodimensionale o bandvariable 
                 ' nulla
             Case 3 ' arraybidimensionale 
 
-                If curArray.AsseCondiviso Then
+                If tipo_oggetto_descrittore.AsseCondiviso Then
 
                     'nulla
 
@@ -63,7 +63,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                     min_ = Double.MaxValue
                     max_ = Double.MinValue
 
-                    CalneZa.EvneZa.MinMaxIngCalcolato(tmpscala, curArray.BytesSingolaVar, 0, curArray.Signed, curArray.FloatValue, tmpmin, tmpmax, 0, Nothing)
+                    CalneZa.EvneZa.MinMaxIngCalcolato(tmpscala, tipo_oggetto_descrittore.BytesSingolaVar, 0, tipo_oggetto_descrittore.Signed, tipo_oggetto_descrittore.FloatValue, tmpmin, tmpmax, 0, Nothing)
                     ' The computed extremes can come back reversed, for instance with a negative
                     ' gain, so they are swapped. tmpmin = 100 and tmpmax = -50 give min_ = -50 and
                     ' max_ = 100.
@@ -96,8 +96,8 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                             ' Single-byte variables go through a Byte, and wider ones through a
                             ' ULong.
-                            If curArray.BytesSingolaVar = 1 Then
-                                temp_b = tmpscala.Ingtobin_X(curgridval, curArray.BytesSingolaVar, curArray.Signed)
+                            If tipo_oggetto_descrittore.BytesSingolaVar = 1 Then
+                                temp_b = tmpscala.Ingtobin_X(curgridval, tipo_oggetto_descrittore.BytesSingolaVar, tipo_oggetto_descrittore.Signed)
                                 ' _dataModified is set only when the raw value actually changes,
                                 ' so clamping or retyping the same value leaves it untouched.
                                 If ContenutoArrayCorrente.Vettore_visualizzato(0, Row, Col) <> temp_b Then
@@ -107,15 +107,15 @@ Partial Public Class Controllo_tipo_CalibrationArray
                                 ' The value is converted back from the raw value, so the cell
                                 ' shows what the stored raw value really represents rather than
                                 ' the typed number.
-                                curgridval = tmpscala.Bintoing_X(CULng(temp_b), curArray.BytesSingolaVar, curArray.Signed)
+                                curgridval = tmpscala.Bintoing_X(CULng(temp_b), tipo_oggetto_descrittore.BytesSingolaVar, tipo_oggetto_descrittore.Signed)
 
                             Else
-                                temp_ul = tmpscala.Ingtobin_X(curgridval, curArray.BytesSingolaVar, curArray.Signed)
+                                temp_ul = tmpscala.Ingtobin_X(curgridval, tipo_oggetto_descrittore.BytesSingolaVar, tipo_oggetto_descrittore.Signed)
                                 If ContenutoArrayCorrente.Vettore_visualizzato(0, Row, Col) <> temp_ul Then
                                     ContenutoArrayCorrente.Vettore_visualizzato(0, Row, Col) = temp_ul
                                     _dataModified = True
                                 End If
-                                curgridval = tmpscala.Bintoing_X(temp_ul, curArray.BytesSingolaVar, curArray.Signed)
+                                curgridval = tmpscala.Bintoing_X(temp_ul, tipo_oggetto_descrittore.BytesSingolaVar, tipo_oggetto_descrittore.Signed)
 
                             End If
 

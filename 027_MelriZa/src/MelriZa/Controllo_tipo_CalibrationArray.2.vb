@@ -750,7 +750,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                     DSCM_Module.desel01(MenuStrip2d.Items("BUTTON15"))
                 End If
 
-                oggetto_in_modifica_locale = CreaOggettoInModifica()
+                tipo_oggetto_descrittore = CreaOggettoInModifica()
 
                 CaricaParametriDiModificaInEditParameters()
 

@@ -49,7 +49,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
     Private Sub UpdateCellColors(ByRef NeedToInitColor As Boolean, ByRef bErrore As Boolean)
         'attiva gestione colori griglie
 
-        DoEventsIfEnabled()
+        If EventsHandling Then System.Windows.Forms.Application.DoEvents()
 
         bErrore = False
 

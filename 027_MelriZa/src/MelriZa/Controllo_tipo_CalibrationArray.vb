@@ -111,6 +111,7 @@ Namespace MelriZa
         Private FrameStamp As UInt64
         Private FrameStampPrevious As UInt64
         Private PositionIndex As Integer
+        Private OffsetBreakpoint1 As Integer
         Private ScrollOffset As Integer
         Private SplitterDistance As Integer
         Private IsHighlighted As Boolean

@@ -577,7 +577,7 @@ Partial Public Class frmProperties
     End Sub
     Public Sub AbilitaTimer()
         Dim Located_timer As Windows.Forms.Timer
-        Located_timer = GetPropTimer()
+        Located_timer = PropTimer
         ' Enabling a Windows Forms timer starts it; clearing the local reference below neither
         ' stops nor releases the timer.
         Located_timer.Enabled = True
@@ -586,7 +586,7 @@ Partial Public Class frmProperties
 
     Public Sub DisabilitaTimer()
         Dim Located_timer As Windows.Forms.Timer
-        Located_timer = GetPropTimer()
+        Located_timer = PropTimer
         ' Setting Enabled to False stops the timer without disposing it, so AbilitaTimer can
         ' restart the same instance.
         Located_timer.Enabled = False

@@ -7,5 +7,11 @@ Namespace MelriZa
 Public Module RuntimeOptions
     Public LOG_SAVE_CUSTOM As Boolean
     Public CancellaChannelsTagNotInRecording As Boolean
+    ''' <summary>Set for the rest of the run once the installation enables programmer mode (AppConfig).</summary>
+    Public ProgrammerMode As Boolean
+
+    Public Sub ActivateProgrammerMode()
+        ProgrammerMode = True
+    End Sub
 End Module
 End Namespace

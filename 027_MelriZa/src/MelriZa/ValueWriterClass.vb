@@ -12,5 +12,12 @@ Public Class ValueWriterClass
     Public Sub New(ByVal controlKey As String)
         Me.ControlKey = controlKey
     End Sub
+
+    ''' <summary>Closes the editor: its text box and slider are hidden and it is no longer Enabled.</summary>
+    Public Sub disabilitaOggettiFreedomAssociatiAlControllo()
+        EditFreedomTextBox.Visible = False
+        EditFreedomSlider.Visible = False
+        Enabled = False
+    End Sub
 End Class
 End Namespace

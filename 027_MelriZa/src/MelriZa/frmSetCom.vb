@@ -157,33 +157,30 @@ Public Class frmSetCom
         AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "DisplayPreviewImage", "Enabled", MelriZaCommonModule.DisplayPreviewEnable, False, False)
         MelriZaCommonModule.DockedTabsEnabled = BoolToInt01(ActivateDockedTabs.Checked)
         AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "DockedTabs", "Enabled", MelriZaCommonModule.DockedTabsEnabled, False, False)
-        DockManager.RefreshDockedTabs()
+        EditorManager.RefreshOpenEditors()
         ' Settings inside an If block are saved, and their refresh routines called, only when the
         ' value differs from AppData. The options outside such blocks are saved on every OK.
         If MelriZaCommonModule.EditorShowAllBP <> (BoolToInt01(showAllBpCheck.Checked)) Then
             MelriZaCommonModule.EditorShowAllBP = (BoolToInt01(showAllBpCheck.Checked))
             AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "EditorShowAllBP", "Enabled", MelriZaCommonModule.EditorShowAllBP, False, False)
-            formUI.RefreshBreakpoints()
-            EditorManager.RefreshShowAllBP()
+            EditorManager.RefreshOpenEditors()
         End If
 
         If MelriZaCommonModule.EditorDynamicEditPoint <> (BoolToInt01(IlPuntoDiModificaSegueIlPuntoDiLavoro.Checked)) Then
             MelriZaCommonModule.EditorDynamicEditPoint = (BoolToInt01(IlPuntoDiModificaSegueIlPuntoDiLavoro.Checked))
             AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "Editor_Dynamic_Edit_Point", "Enabled", MelriZaCommonModule.EditorDynamicEditPoint, False, False)
-            EditorManager.RefreshDynamicEditPoint()
+            EditorManager.RefreshOpenEditors()
         End If
 
         If MelriZaCommonModule.ConfirmChangesOnline <> (BoolToInt01(F8online.Checked)) Then
             MelriZaCommonModule.ConfirmChangesOnline = (BoolToInt01(F8online.Checked))
             AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "ConfirmCalibrationArrayChange_Online", "Enabled", MelriZaCommonModule.ConfirmChangesOnline, False, False)
-            EditorManager.RefreshConfirmMode()
-            formUI.UpdateCalibrationConfirmMode()
+            EditorManager.RefreshOpenEditors()
         End If
         If MelriZaCommonModule.ConfirmChangesOffline <> (BoolToInt01(F8offline.Checked)) Then
             MelriZaCommonModule.ConfirmChangesOffline = (BoolToInt01(F8offline.Checked))
             AppContext.AppContext.DeviceCatalog.Salva_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, "ConfirmCalibrationArrayChange_Offline", "Enabled", MelriZaCommonModule.ConfirmChangesOffline, False, False)
-            EditorManager.RefreshConfirmMode()
-            formUI.UpdateCalibrationConfirmMode()
+            EditorManager.RefreshOpenEditors()
         End If
         If MelriZaCommonModule.ValueSliderEnabled <> (BoolToInt01(ValueSliderEnable.Checked)) Then
             MelriZaCommonModule.ValueSliderEnabled = (BoolToInt01(ValueSliderEnable.Checked))
@@ -308,7 +305,7 @@ Public Class frmSetCom
         ' recorded.
         Me.Enabled = False
 
-        formUI.FindSerialPortsAvaliables(MelriZaCommonModule.SerialPortsAvailable)
+        EditorManager.FindSerialPortsAvaliables(MelriZaCommonModule.SerialPortsAvailable)
 
         ' Flags that are not 0 or 1 are reset to 0 before being shown, so a corrupt value loads
         ' unchecked and, for ExternalKnobsType, as serial. Values shown further down with "= 1"
@@ -324,8 +321,8 @@ Public Class frmSetCom
         PotSideGridColumnCount.Value = MelriZaCommonModule.PotSideGridColumns
         learnEnable.Checked = (MelriZaCommonModule.LearnEnabled <> 0)
         ActivateDockedTabs.Checked = (MelriZaCommonModule.DockedTabsEnabled <> 0)
-        ' The docked-tabs option can be changed only when EnableTab1000 returns 0.
-        ActivateDockedTabs.Enabled = (MelriZaCommonModule.EnableTab1000() = 0)
+        ' The docked-tabs option can be changed only while no page is open.
+        ActivateDockedTabs.Enabled = (App.DeviceStatus.CalibrationTools.CountPendingPages() = 0)
         ActivateDockedTabs.Visible = True
         DisplayPreviewEnable.Checked = (MelriZaCommonModule.DisplayPreviewEnable <> 0)
         DisplayPreviewImageMaxSize.Text = Trim(Str(MelriZaCommonModule.DisplayPreviewImageMaxSize))

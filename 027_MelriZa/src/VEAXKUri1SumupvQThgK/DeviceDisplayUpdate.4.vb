@@ -676,7 +676,7 @@ Partial Friend Class DisplayController
         Next
 
         If MelriZaCommonModule.FormStates(CInt(FormIndex)).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART Then
-            If PollingModule.ScanStage = 2 Then ChartPane.GiveMeStripChartValues()
+            If PollingModule.ScanStage = 2 Then ChartPane.AppendDataPoints()
         End If
 
     End Sub

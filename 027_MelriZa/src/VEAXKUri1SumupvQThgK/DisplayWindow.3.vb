@@ -148,7 +148,7 @@ Partial Friend Class DisplayController
                             If Dimmi.Width > gn Then gn = Dimmi.Width
                             _dragStartY = _dragStartY + Dimmi.Height + 1
                             _dragStartY = CalibrationTools.SnapToNearestEightValue(_dragStartY)
-                            If (_dragStartY + Dimmi.Height) > ContentPanel.Height - ChartPane.HeightOfTaskBar() - 0 Then
+                            If (_dragStartY + Dimmi.Height) > ContentPanel.Height - ChartPane.GetStatusBarHeight() - 0 Then
                                 _dragStartY = ybase : _dragStartX += gn : _dragStartX = CalibrationTools.SnapToNearestEightMultiple(_dragStartX) : gn = 0
                             End If
                             PushRedoState(cCt) : cCt.Selected = True : CalibrationTools.RenumberControlsOrder(FormIndex)
@@ -212,7 +212,7 @@ Partial Friend Class DisplayController
                             ' Knobs leave a gap of 3 between rows, where other elements leave 1.
                             _dragStartY = _dragStartY + Dimmi.Height + 3
                             _dragStartY = CalibrationTools.SnapToNearestEightValue(_dragStartY)
-                            If (_dragStartY + Dimmi.Height) > ContentPanel.Height - ChartPane.HeightOfTaskBar() - 0 Then
+                            If (_dragStartY + Dimmi.Height) > ContentPanel.Height - ChartPane.GetStatusBarHeight() - 0 Then
                                 _dragStartY = ybase : _dragStartX += gn : _dragStartX = CalibrationTools.SnapToNearestEightMultiple(_dragStartX) : gn = 0
                             End If
                             PushRedoState(cCt) : cCt.Selected = True : CalibrationTools.RenumberControlsOrder(FormIndex)

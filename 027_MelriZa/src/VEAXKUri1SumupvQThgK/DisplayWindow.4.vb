@@ -246,11 +246,11 @@ Partial Friend Class DisplayController
 
     Private Function TryCapture(ByVal target As Control, ByRef image As Bitmap) As Boolean
         Dim result As Boolean
-        ' A capture is attempted only when Timeout equals 1. Otherwise, or on any exception, the
+        ' A capture is attempted only when page previews are on (DisplayPreviewEnable 1). Otherwise, or on any exception, the
         ' result is False and image is left to the callee.
-        If App.DeviceStatus.CalibrationTools.Timeout = 1 Then
+        If MelriZaCommonModule.DisplayPreviewEnable = 1 Then
             Try
-                result = App.DeviceStatus.CalibrationTools.CaptureControlToBitmap(target, image, App.DeviceStatus.CalibrationTools.Counter)
+                result = App.DeviceStatus.CalibrationTools.CaptureControlToBitmap(target, image, MelriZaCommonModule.DisplayPreviewImageMaxSize)
             Catch ex As Exception
                 CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                 result = False

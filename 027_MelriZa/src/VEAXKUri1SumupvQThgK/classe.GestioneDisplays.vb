@@ -403,7 +403,7 @@ Partial Friend Class DisplayController
             Dim options As MsgBoxStyle
             ' Cancel is offered only when neither CalibrationTools.IsVisibleState nor a fallback
             ' screen is set. With Yes/No, cancelled always stays False.
-            If (CalibrationTools.IsVisibleState Or Not _fallbackScreen Is Nothing) Then
+            If (MelriZaCommonModule.IsClosing Or Not _fallbackScreen Is Nothing) Then
                 options = MsgBoxStyle.YesNo
             Else
                 options = MsgBoxStyle.YesNoCancel
