@@ -38,6 +38,7 @@ Public Class frmMDI
         MainWindowModule.MainTabStrip = PagesTabStrip
         MainWindowModule.TabChangeTimer = EndTimer
         MainWindowModule.ContentPanel = FixedScreensContainer
+        FixedScreensContainer.Controls.Add(MelriZaCommonModule.FixedScreensContainer)
         MainWindowModule.SideSplitter = FixedScreensExpandableSplitter
         MainWindowModule.SideStatusStrip = LogFixedAreaStatusStrip
         MainWindowModule.PrimaryStatusStrip = LogStatusStrip
@@ -204,7 +205,7 @@ Public Class frmMDI
                 End If
                 Dim ev As New System.Windows.Forms.KeyEventArgs(key)
 
-                MelriZaCommonModule.ItemControllers(ActiveScreenIndex).AttivaHotKey(Me, ev)
+                MelriZaCommonModule.ItemControllers(ActiveScreenIndex).HandleKeyDown(Me, ev)
 
             End If
         End If

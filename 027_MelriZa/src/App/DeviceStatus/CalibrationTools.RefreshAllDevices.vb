@@ -281,7 +281,7 @@ Partial Module CalibrationTools
 
                                 BuildCalibrationEntry(j)
 
-                                MelriZaCommonModule.ItemControllers(j).ReloadCalibrationLayout()
+                                MelriZaCommonModule.ItemControllers(j).ArrangeCalibrationItems()
 
                             End If
 
@@ -686,7 +686,7 @@ Partial Module CalibrationTools
 
         SelectLearnDatabase()
 
-        RefreshWindowMenu()
+        UpdateWindowMenu()
 
         ' Hide runs before show, so if both are pending the grids end up visible.
         If LogService.HideGridsPending Then
