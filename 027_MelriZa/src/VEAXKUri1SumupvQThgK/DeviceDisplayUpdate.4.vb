@@ -126,7 +126,7 @@ Partial Friend Class DisplayController
                                     If (LeggiPot = False) Then
                                         ' If the knob cannot be read, the value falls back to the
                                         ' clamped pointer position.
-                                        KnobController.RefreshKnobValue(CtrlMsg)
+                                        KnobController.FlagPotenziometriLetturaIniziale_GetFalse(CtrlMsg)
                                         dblVAlore = GetClampedPointerValue(CtrlMsg)
                                     Else
                                         ' dblValoreConv still holds the largest raw value for

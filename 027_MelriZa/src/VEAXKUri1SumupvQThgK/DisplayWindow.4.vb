@@ -246,11 +246,11 @@ Partial Friend Class DisplayController
 
     Private Function TryCapture(ByVal target As Control, ByRef image As Bitmap) As Boolean
         Dim result As Boolean
-        ' A capture is attempted only when the display preview option is on (1). Otherwise, or on any exception, the
+        ' A capture is attempted only when page previews are on (DisplayPreviewEnable 1). Otherwise, or on any exception, the
         ' result is False and image is left to the callee.
         If MelriZaCommonModule.DisplayPreviewEnable = 1 Then
             Try
-                result = App.DeviceStatus.CalibrationTools.CaptureControlToBitmap(target, image, App.DeviceStatus.CalibrationTools.Counter)
+                result = App.DeviceStatus.CalibrationTools.CaptureControlToBitmap(target, image, MelriZaCommonModule.DisplayPreviewImageMaxSize)
             Catch ex As Exception
                 CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                 result = False

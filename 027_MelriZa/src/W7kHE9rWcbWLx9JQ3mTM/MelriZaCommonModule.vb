@@ -566,8 +566,8 @@ Partial Friend Module MelriZaCommonModule
 
     ''' <summary>The page of the fixed area (the main window's left panel): windows opened with no page name go there.</summary>
     Public FixedScreensContainer As New UserControlTabContainer With {.PageKey = "", .Dock = DockStyle.Fill}
-    ''' <summary>The options form shows the advanced serial settings; off by default.</summary>
-    Public EnableAdvancedSerialSettings As Boolean
+    ''' <summary>The options form shows the advanced serial settings.</summary>
+    Public EnableAdvancedSerialSettings As Boolean = True
     ''' <summary>The developer's mode (run under a debugger): the options form shows the debug command.</summary>
     Public EnableProgrammerMode As Boolean = CalneZa.CommonModuleAC.CheckDev()
 
