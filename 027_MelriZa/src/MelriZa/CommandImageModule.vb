@@ -5,6 +5,8 @@
 Module CommandImageModule
     ''' <summary>A copy of the picture with every pixel turned to the hue given; saturation, lightness and alpha kept.</summary>
     Public Function ChangeHue(ByVal hue As Single, ByVal source As Bitmap) As Bitmap
+        ' A picture not among the sources (My.Resources gives none) stays none.
+        If source Is Nothing Then Return Nothing
         Dim result As New Bitmap(source.Width, source.Height)
         For y As Integer = 0 To source.Height - 1
             For x As Integer = 0 To source.Width - 1
@@ -18,6 +20,7 @@ Module CommandImageModule
     ''' <summary>The mean of the pixels in the rectangle (left, width, top, height), clipped to the picture.</summary>
     Public Function GetAverageColor(ByVal source As Bitmap, ByVal left As Integer, ByVal width As Integer, ByVal top As Integer, ByVal height As Integer) As Color
         Dim r, g, b, n As Long
+        If source Is Nothing Then Return Color.Empty
         For y As Integer = Math.Max(0, top) To Math.Min(source.Height, top + height) - 1
             For x As Integer = Math.Max(0, left) To Math.Min(source.Width, left + width) - 1
                 Dim c As Color = source.GetPixel(x, y)

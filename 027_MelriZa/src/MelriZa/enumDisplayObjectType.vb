@@ -5,8 +5,8 @@ Namespace MelriZa
 ''' and map.
 ''' </summary>
 Public Enum enumDisplayObjectType As Short
-    TIPO_MISURE = 1
-    TIPO_TESTO = 2
+    TIPO_TESTO = 1
+    TIPO_MISURE = 2
     TIPO_LED_DI_STATO = 4
     TIPO_GAUGE = 5
     TIPO_CONTROLLO = 6

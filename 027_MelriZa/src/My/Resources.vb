@@ -47,7 +47,7 @@ Namespace My.Resources
         Friend ReadOnly Property colori As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property crono As System.Drawing.Icon = Nothing
         Friend ReadOnly Property disable As System.Drawing.Bitmap = Nothing
-        Friend ReadOnly Property disabledQ As System.Drawing.Bitmap = Nothing
+        Friend ReadOnly Property disabledQ As System.Drawing.Bitmap = CommandButton(System.Drawing.Color.Silver, False)
         Friend ReadOnly Property dynamicchange16 As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property emptyimage As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property file_export_16x16 As System.Drawing.Bitmap = Nothing
@@ -61,7 +61,7 @@ Namespace My.Resources
         Friend ReadOnly Property g3d_gr2 As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property gear_16 As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property graph As System.Drawing.Bitmap = Nothing
-        Friend ReadOnly Property hoveredQ As System.Drawing.Bitmap = Nothing
+        Friend ReadOnly Property hoveredQ As System.Drawing.Bitmap = CommandButton(System.Drawing.Color.Salmon, False)
         Friend ReadOnly Property i16c_semafororosso16_161 As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property info As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property layers As System.Drawing.Bitmap = Nothing
@@ -73,15 +73,15 @@ Namespace My.Resources
         Friend ReadOnly Property logo_200_2015 As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property meno As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property move6 As System.Drawing.Bitmap = Nothing
-        Friend ReadOnly Property normalQ As System.Drawing.Bitmap = Nothing
+        Friend ReadOnly Property normalQ As System.Drawing.Bitmap = CommandButton(System.Drawing.Color.IndianRed, False)
         Friend ReadOnly Property normalQG As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property openHS As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property outside As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property page As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property pause_16 As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property piu As System.Drawing.Bitmap = Nothing
-        Friend ReadOnly Property pressedQ As System.Drawing.Bitmap = Nothing
-        Friend ReadOnly Property pressedQFlat As System.Drawing.Bitmap = Nothing
+        Friend ReadOnly Property pressedQ As System.Drawing.Bitmap = CommandButton(System.Drawing.Color.Firebrick, False)
+        Friend ReadOnly Property pressedQFlat As System.Drawing.Bitmap = CommandButton(System.Drawing.Color.Firebrick, True)
         Friend ReadOnly Property print_printer_32x32 As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property puntino_modifica_W1 As System.Drawing.Bitmap = Nothing
         Friend ReadOnly Property qoff As System.Drawing.Bitmap = Nothing
@@ -105,6 +105,17 @@ Namespace My.Resources
         Friend ReadOnly Property red_led_L As System.Drawing.Bitmap = Led(System.Drawing.Color.Red, False)
         Friend ReadOnly Property yellow_led_H As System.Drawing.Bitmap = Led(System.Drawing.Color.Yellow, True)
         Friend ReadOnly Property yellow_led_L As System.Drawing.Bitmap = Led(System.Drawing.Color.Yellow, False)
+
+        ' The command button's pictures are drawn too: a button of its state's colour (its hue is
+        ' what the command's hue turns), flat or with a lit edge.
+        Private Function CommandButton(ByVal colour As System.Drawing.Color, ByVal flat As Boolean) As System.Drawing.Bitmap
+            Dim picture As New System.Drawing.Bitmap(32, 32)
+            Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(picture), brush As New System.Drawing.SolidBrush(colour)
+                g.FillRectangle(brush, 2, 2, 28, 28)
+                If Not flat Then g.DrawRectangle(System.Drawing.Pens.White, 3, 3, 25, 25)
+            End Using
+            Return picture
+        End Function
 
         Private Function Led(ByVal colour As System.Drawing.Color, ByVal isOn As Boolean) As System.Drawing.Bitmap
             Dim picture As New System.Drawing.Bitmap(16, 16)

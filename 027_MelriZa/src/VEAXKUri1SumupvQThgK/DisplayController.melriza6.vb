@@ -30,7 +30,9 @@ Partial Friend Class DisplayController
         OnDeactivated(Me, EventArgs.Empty)
     End Sub
 
+    ''' <summary>A page just created: its editor state (selection, undo and redo, chart) and its controls are built, and it is shown.</summary>
     Public Sub ShowWindow()
+        SetArrayMovimento()
         Shown = True
     End Sub
 

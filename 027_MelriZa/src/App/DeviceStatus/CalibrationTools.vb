@@ -973,7 +973,7 @@ Partial Module CalibrationTools
                             False,
                             realChild) Then
 
-            ItemControllers(newFormIndex).ResetState(False)
+            ItemControllers(newFormIndex).SetArrayMovimento()
 
         End If
 
