@@ -72,7 +72,7 @@ Partial Module CalibrationTools
 
 
             Select Case MelriZaCommonModule.FormStates(windowIndex).Sottomodalita_comunicazione
-                Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART, MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
+                Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART, MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY
                     'gestione dati associati allo strip chart
                     If d_lm.EFIDtbTableFieldExists("StripChartVisible") Then
                         ' Fields are rewritten only when the value differs, and Val compares them
@@ -140,7 +140,7 @@ Partial Module CalibrationTools
             ' The per-control table depends on the mode. Strip-chart and configuration windows use
             ' WinCfg; calibration windows use CalibrationItems.
             Select Case MelriZaCommonModule.FormStates(windowIndex).Sottomodalita_comunicazione
-                Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART, MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
+                Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART, MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY
                     Dim gp_b As Boolean = False
                     d_lm.EFIDtbSetActiveTable("WinCfg", 0, gp_b)
                 Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE
@@ -167,7 +167,7 @@ Partial Module CalibrationTools
             ' With no updatable controls no record is added and the item table stays empty.
             If numut > 0 Then d_lm.EFIDtbTableAddRecord(numut)
             Select Case MelriZaCommonModule.FormStates(windowIndex).Sottomodalita_comunicazione
-                Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART, MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
+                Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART, MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY
 
                     ' Columns that older templates lack are added before any record value is
                     ' written, so the writes below always find their field.

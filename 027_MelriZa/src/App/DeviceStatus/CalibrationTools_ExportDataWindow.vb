@@ -93,9 +93,9 @@ Partial Module CalibrationTools
         dadaDS.Tables("Main").Columns.Add(New DataColumn("Height", Type.GetType("System.Int32")))
         dadaDS.Tables("Main").Columns.Add(New DataColumn("Loggable", Type.GetType("System.Boolean")))
         Select Case FormStates(i_QueueindexInt).Sottomodalita_comunicazione
-            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART, DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
+            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART, DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY
 
-                ' These columns exist only in strip chart and RTPC modes. Their DefaultValue is
+                ' These columns exist only in display and strip chart modes. Their DefaultValue is
                 ' what any unassigned field in the Main row ends up holding.
                 Dim l_New_Column_DataColumn As DataColumn = New DataColumn("StripChartVisible", Type.GetType("System.Boolean")) With {.DefaultValue = False}
                 dadaDS.Tables("Main").Columns.Add(l_New_Column_DataColumn)
@@ -120,7 +120,7 @@ Partial Module CalibrationTools
         l_MainDataRow("Loggable") = FormStates(i_QueueindexInt).LogEnable
         l_MainDataRow("WindowState") = FileAttribute.Normal
         Select Case FormStates(i_QueueindexInt).Sottomodalita_comunicazione
-            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART, DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
+            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART, DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY
                 ' For RTPC windows only this field is written. The single-track, interval and
                 ' dock-mode fields keep the defaults applied by NewRow: True, 8 and Fill.
                 ' StripChartDisplayMode is never assigned, so it always holds 1.
@@ -141,7 +141,7 @@ Partial Module CalibrationTools
 
         '*** PARAMETRI SPECIFICI PER TIPO CONTROLLO ***
         Select Case FormStates(i_QueueindexInt).Sottomodalita_comunicazione
-            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART, DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART 'Display
+            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART, DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY 'Display
 
                 Dim l_tablenameSTR As String = ""
 
