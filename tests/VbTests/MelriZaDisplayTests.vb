@@ -4,7 +4,7 @@ Imports App.DeviceStatus
 Imports W7kHE9rWcbWLx9JQ3mTM
 
 ' 027 MelriZa, the display program: the display editor builds a page from its popup menu, and
-' the page is saved, frozen and opened again.
+' the page is saved and opened again.
 Public Class MelriZaDisplayTests
     Implements IDisposable
 
@@ -95,6 +95,14 @@ Public Class MelriZaDisplayTests
         Assert.Equal(text.posx, back.posx)
         Assert.Equal(text.posy, back.posy)
         Assert.False(MelriZaCommonModule.FormStates(opened).Frozen)
+    End Sub
+
+    <Fact>
+    Public Sub MissingOrDamagedPageFileOpensNothing()
+        Assert.Equal(-1, CalibrationTools.OpenDeviceWindow(".\NONE.WDBX", True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, ""))
+        File.WriteAllText("BROKEN.WDBX", "<DataWindow><Main><Top>")
+        Assert.Equal(-1, CalibrationTools.OpenDeviceWindow(".\BROKEN.WDBX", True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, ""))
+        Assert.False(MelriZaCommonModule.FormStates.Any(Function(f) f.Loaded))
     End Sub
 
 End Class
