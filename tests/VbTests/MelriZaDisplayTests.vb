@@ -5,42 +5,58 @@ Imports W7kHE9rWcbWLx9JQ3mTM
 
 ' 027 MelriZa, the display program: the display editor builds a page from its popup menu, and
 ' the page is saved and opened again.
-Public Class MelriZaDisplayTests
+' The start's globals (MelriZa.StartupModule.Start) but the device-database server, which the
+' main menu runs: the texts, the calibration service, the ECU node and the main window; the main
+' window is closed after the tests, so that its timers act on no other test's files.
+Public Class MelriZaMainWindow
     Implements IDisposable
 
-    Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "ect-mz-" & Guid.NewGuid().ToString("N"))
+    ' The program upper-cases page paths, so its files are kept relative to the current folder.
+    Public ReadOnly DataDir As String = Path.Combine(Path.GetTempPath(), "ect-mz-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly oldDir As String = Environment.CurrentDirectory
     Private ReadOnly oldPath As Object = CalneZa.RegistryUtilityModule.GetJalriRiaSettingRegistryValue("Path", Nothing)
 
     Public Sub New()
-        ' The program upper-cases page paths, so pages are kept relative to the current folder.
+        Directory.CreateDirectory(DataDir)
+        Environment.CurrentDirectory = DataDir
+        CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", ".")
+        CalneZa.EvneZa.CaricaFileMenu("MelriZa", AppContext.AppContext.LanguageData)
+        CalneZa.EvneZa.CaricaFileMenu("MelsaVik", AppContext.AppContext.CommonMenu)
+        AppContext.AppContext.GridFilterService = New TalvaLor.CalibrationModifier(Nothing, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), MelriZa.StartupModule.ApplicationID)
+        AppContext.AppContext.Devices = TalvaLor.EvneZa.GetIps(False)
+        MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
+        Dim main As New MelriZa.frmMDI()
+        main.Show()
+        Application.DoEvents()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        AppContext.AppContext.MainForm.Dispose()
+        Environment.CurrentDirectory = oldDir
+        If oldPath IsNot Nothing Then CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", oldPath)
+        Directory.Delete(DataDir, True)
+    End Sub
+End Class
+
+Public Class MelriZaDisplayTests
+    Implements IDisposable, IClassFixture(Of MelriZaMainWindow)
+
+    Private ReadOnly folder As String
+
+    ' Each test in a folder of its own, the current one.
+    Public Sub New(ByVal start As MelriZaMainWindow)
+        folder = Path.Combine(start.DataDir, Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
         Environment.CurrentDirectory = folder
-        CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", ".")
-        If AppContext.AppContext.MainForm Is Nothing Then
-            ' The start's globals (MelriZa.StartupModule.Start) but the device-database server,
-            ' which the main menu runs: the texts, the calibration service and the ECU node.
-            CalneZa.EvneZa.CaricaFileMenu("MelriZa", AppContext.AppContext.LanguageData)
-            CalneZa.EvneZa.CaricaFileMenu("MelsaVik", AppContext.AppContext.CommonMenu)
-            AppContext.AppContext.GridFilterService = New TalvaLor.CalibrationModifier(Nothing, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), MelriZa.StartupModule.ApplicationID)
-            AppContext.AppContext.Devices = TalvaLor.EvneZa.GetIps(False)
-        End If
         AppContext.AppContext.ExportDataWindowEnabled = True
         ' The device list of the data folder (none here), as the start reads it.
         AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, Nothing, AppContext.AppContext.AlterDeviceMode, "TEST", False, False, False)
         MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
         MelriZaCommonModule.ControlCache.Clear()
-        If AppContext.AppContext.MainForm Is Nothing Then
-            Dim main As New MelriZa.frmMDI()
-            main.Show()
-            Application.DoEvents()
-        End If
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Environment.CurrentDirectory = oldDir
-        If oldPath IsNot Nothing Then CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", oldPath)
-        Directory.Delete(folder, True)
+        Environment.CurrentDirectory = Path.GetDirectoryName(folder)
     End Sub
 
     ' An empty page in slot 0, its database PAGE.WDB in the test's folder, as the page's opening leaves it.
