@@ -9,6 +9,7 @@ Module EditorPages
     Private ScalingsPanel As ScalingsControl
     Private IncrementsPanel As IncrementsControl
     Private ValuesPanel As Values_Control
+    Private ArrayPanels(3) As ArrayContainerControl
 
     Private Function Placed(Of T As {Control, New})(ByRef panel As T, ByVal page As Panel) As T
         If panel Is Nothing Then
@@ -32,6 +33,30 @@ Module EditorPages
 
     Public Function GetCalibrationValuesControl() As Values_Control
         Return Placed(ValuesPanel, frmDeviceEditor.Values_Sfondo)
+    End Function
+
+    ''' <summary>The array panel of kind tipo (0 shared axes, 1 curves, 2 maps, 3 cuboids), its kind set when it is placed.</summary>
+    Private Function ArrayPanel(ByVal tipo As Byte, ByVal page As Panel) As ArrayContainerControl
+        If ArrayPanels(tipo) Is Nothing Then
+            Placed(ArrayPanels(tipo), page).SetTipoArray(tipo)
+        End If
+        Return ArrayPanels(tipo)
+    End Function
+
+    Public Function GetCalibrationSharedAxesControl() As ArrayContainerControl
+        Return ArrayPanel(0, frmDeviceEditor.SharedAxes_Sfondo)
+    End Function
+
+    Public Function GetCalibrationCurvesControl() As ArrayContainerControl
+        Return ArrayPanel(1, frmDeviceEditor.Curves_Sfondo)
+    End Function
+
+    Public Function GetCalibrationMapsControl() As ArrayContainerControl
+        Return ArrayPanel(2, frmDeviceEditor.Maps_Sfondo)
+    End Function
+
+    Public Function GetCalibrationCuboidsControl() As ArrayContainerControl
+        Return ArrayPanel(3, frmDeviceEditor.Cuboids_Sfondo)
     End Function
 
 End Module

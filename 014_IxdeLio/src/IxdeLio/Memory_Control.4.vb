@@ -27,7 +27,7 @@ Partial Public Class Memory_Control
     Private Sub FlashCodeStart_KeyDown(sender As System.Object, e As System.Windows.Forms.KeyEventArgs) Handles FlashCodeStart.KeyDown
         ' Every handler in this control starts with these two guards, so filling controls while
         ' event handling is off or the grid is locked is not counted as an edit.
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         ' Text fields pass the same index and table name, so every edit here is tied to the
         ' MemoryMap table.
@@ -35,103 +35,103 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub FlashCodeStart_LostFocus(sender As System.Object, e As System.EventArgs) Handles FlashCodeStart.LostFocus
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         TextBoxLostFocus(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
     End Sub
 
     Private Sub FlashCodeStart_TextChanged(sender As System.Object, e As System.EventArgs) Handles FlashCodeStart.TextChanged
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         SetHasChanges(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
     End Sub
 
     Private Sub FlashCodeSize_KeyDown(sender As System.Object, e As System.Windows.Forms.KeyEventArgs) Handles FlashCodeSize.KeyDown
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         TextBoxKeyDown(CType(sender, TextBox), e, MemoryMapIndex, "MemoryMap")
     End Sub
 
     Private Sub FlashCodeSize_LostFocus(sender As System.Object, e As System.EventArgs) Handles FlashCodeSize.LostFocus
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         TextBoxLostFocus(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
     End Sub
 
     Private Sub FlashCodeSize_TextChanged(sender As System.Object, e As System.EventArgs) Handles FlashCodeSize.TextChanged
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         SetHasChanges(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
     End Sub
 
     Private Sub ByteUpdateDelay_KeyDown(sender As System.Object, e As System.Windows.Forms.KeyEventArgs) Handles ByteUpdateDelay.KeyDown
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         TextBoxKeyDown(CType(sender, TextBox), e, MemoryMapIndex, "MemoryMap")
     End Sub
 
     Private Sub ByteUpdateDelay_LostFocus(sender As System.Object, e As System.EventArgs) Handles ByteUpdateDelay.LostFocus
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         TextBoxLostFocus(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
     End Sub
 
     Private Sub ByteUpdateDelay_TextChanged(sender As System.Object, e As System.EventArgs) Handles ByteUpdateDelay.TextChanged
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         SetHasChanges(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
     End Sub
 
     Private Sub ByteUpdateDelay_PermanentWrite_KeyDown(sender As System.Object, e As System.Windows.Forms.KeyEventArgs) Handles ByteUpdateDelay_PermanentWrite.KeyDown
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         TextBoxKeyDown(CType(sender, TextBox), e, MemoryMapIndex, "MemoryMap")
     End Sub
 
     Private Sub ByteUpdateDelay_PermanentWrite_LostFocus(sender As System.Object, e As System.EventArgs) Handles ByteUpdateDelay_PermanentWrite.LostFocus
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         TextBoxLostFocus(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
     End Sub
 
     Private Sub ByteUpdateDelay_PermanentWrite_TextChanged(sender As System.Object, e As System.EventArgs) Handles ByteUpdateDelay_PermanentWrite.TextChanged
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         SetHasChanges(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
     End Sub
 
     Private Sub MaxDownloadBuffer_KeyDown(sender As System.Object, e As System.Windows.Forms.KeyEventArgs) Handles MaxDownloadBuffer.KeyDown
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         TextBoxKeyDown(CType(sender, TextBox), e, MemoryMapIndex, "MemoryMap")
     End Sub
 
     Private Sub MaxDownloadBuffer_LostFocus(sender As System.Object, e As System.EventArgs) Handles MaxDownloadBuffer.LostFocus
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         TextBoxLostFocus(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
     End Sub
 
     Private Sub MaxDownloadBuffer_TextChanged(sender As System.Object, e As System.EventArgs) Handles MaxDownloadBuffer.TextChanged
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         SetHasChanges(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
     End Sub
 
     Private Sub OutputMode_KeyDown(sender As System.Object, e As System.Windows.Forms.KeyEventArgs) Handles OutputMode.KeyDown
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         TextBoxKeyDown(CType(sender, TextBox), e, MemoryMapIndex, "MemoryMap")
     End Sub
 
     Private Sub OutputMode_LostFocus(sender As System.Object, e As System.EventArgs) Handles OutputMode.LostFocus
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         TextBoxLostFocus(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
     End Sub
 
     Private Sub OutputMode_TextChanged(sender As System.Object, e As System.EventArgs) Handles OutputMode.TextChanged
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         SetHasChanges(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
     End Sub
@@ -251,7 +251,7 @@ Partial Public Class Memory_Control
 #Region "MemoryMapGrid Events"
 
     Private Sub TestIdDevice_CheckStateChanged(sender As System.Object, e As System.EventArgs) Handles TestIdDevice.CheckStateChanged
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         ' The navigator position is used directly as the row index, so the binding source must
         ' list MemoryMap rows in table order, without sorting or filtering.
@@ -268,7 +268,7 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub BindingNavigatorAddNewItem_Click(sender As System.Object, e As System.EventArgs) Handles BindingNavigatorAddNewItem.Click
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         Dim NewRow As System.Data.DataRow
         NewRow = DeviceDataSet.Tables("MemoryMap").NewRow
@@ -287,7 +287,7 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub BindingNavigatorDeleteItem_Click(sender As System.Object, e As System.EventArgs) Handles BindingNavigatorDeleteItem.Click
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         If MemoryMapNavigator.BindingSource.List.Count > 0 Then
             Dim rowV As DataRowView
@@ -313,7 +313,7 @@ Partial Public Class Memory_Control
 #Region "LearnDataGrid Events"
 
     Private Sub Comparison_CheckStateChanged(sender As System.Object, e As System.EventArgs) Handles Comparison.CheckStateChanged
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         Dim Position As Integer = MemoryMapNavigator.BindingSource.Position
         If Math.Abs(CType(DeviceDataSet.Tables("MemoryMap").Rows(Position).Item("Comparison"), Integer)) <> Comparison.CheckState Then
@@ -323,7 +323,7 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub LearnEnable_CheckStateChanged(sender As System.Object, e As System.EventArgs) Handles LearnEnable.CheckStateChanged
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         Dim Position As Integer = MemoryMapNavigator.BindingSource.Position
         If Math.Abs(CType(DeviceDataSet.Tables("MemoryMap").Rows(Position).Item("LearnEnable"), Integer)) <> LearnEnable.CheckState Then
@@ -336,7 +336,7 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub LearnDataGrid_CellEndEdit(sender As System.Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles LearnDataGrid.CellEndEdit
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         Dim Position As Integer = MemoryMapNavigator.BindingSource.Position
         Dim r As DataRow = DeviceDataSet.Tables("MemoryMap").Rows(Position)
@@ -375,7 +375,7 @@ Partial Public Class Memory_Control
     End Sub
 
     Public Sub VerificaCorrettezzaIndirizzo(sender As Object)
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not CommonModule1.AbilitaGestioneEventi Then Exit Sub
         If myLockGrid Then Exit Sub
         Dim txt As String = CType(sender, TextBox).Text
         Dim IsMemMap As Boolean = False

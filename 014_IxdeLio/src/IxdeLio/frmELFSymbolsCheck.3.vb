@@ -60,27 +60,27 @@ Partial Public Class FrmELFSymbolsCheck
 
                 If Prefisso <> "" Then
                     Dim i As Integer
-                    For i = 0 To UBound(ElfCaricato.ListaVariabiliElfOriginale)
+                    For i = 0 To UBound(ElfClassObject.ListaVariabiliElfOriginale)
                         ' Only symbols whose address lies between IndirizzoMinimo and
                         ' IndirizzoMassimo, inclusive, are listed.
-                        If CLng(ElfCaricato.ListaVariabiliElfOriginale(i).DaDll.Address) >= IndirizzoMinimo And CLng(ElfCaricato.ListaVariabiliElfOriginale(i).DaDll.Address) <= IndirizzoMassimo Then
+                        If CLng(ElfClassObject.ListaVariabiliElfOriginale(i).DaDll.Address) >= IndirizzoMinimo And CLng(ElfClassObject.ListaVariabiliElfOriginale(i).DaDll.Address) <= IndirizzoMassimo Then
                             ' InStr returning 1 means the name starts with the prefix.
-                            If InStr(ElfCaricato.ListaVariabiliElfOriginale(i).DaDll.Name, Prefisso) = 1 Then
+                            If InStr(ElfClassObject.ListaVariabiliElfOriginale(i).DaDll.Name, Prefisso) = 1 Then
                                 ' An exact name match discards the partial matches collected so
                                 ' far. The loop then exits after adding it, so it ends up as the
                                 ' only row.
-                                If ElfCaricato.ListaVariabiliElfOriginale(i).DaDll.Name = Prefisso Then
+                                If ElfClassObject.ListaVariabiliElfOriginale(i).DaDll.Name = Prefisso Then
                                     ListaBruta.Rows.Clear()
                                 End If
 
                                 Dim nuovariga As DataRow
                                 nuovariga = ListaBruta.NewRow
-                                nuovariga("FactoryName") = ElfCaricato.ListaVariabiliElfOriginale(i).DaDll.Name
-                                nuovariga("Address") = "0x" & FixedSizeAddressHex(ElfCaricato.ListaVariabiliElfOriginale(i).DaDll.Address, 4)
-                                nuovariga("NByte") = CStr(ElfCaricato.ListaVariabiliElfOriginale(i).DaDll.byteSize)
-                                nuovariga("ELFVarType") = CStr(ElfCaricato.ListaVariabiliElfOriginale(i).DaDll.flagELFVarType).Trim
+                                nuovariga("FactoryName") = ElfClassObject.ListaVariabiliElfOriginale(i).DaDll.Name
+                                nuovariga("Address") = "0x" & FixedSizeAddressHex(ElfClassObject.ListaVariabiliElfOriginale(i).DaDll.Address, 4)
+                                nuovariga("NByte") = CStr(ElfClassObject.ListaVariabiliElfOriginale(i).DaDll.byteSize)
+                                nuovariga("ELFVarType") = CStr(ElfClassObject.ListaVariabiliElfOriginale(i).DaDll.flagELFVarType).Trim
                                 ListaBruta.Rows.Add(nuovariga)
-                                If ElfCaricato.ListaVariabiliElfOriginale(i).DaDll.Name = Prefisso Then
+                                If ElfClassObject.ListaVariabiliElfOriginale(i).DaDll.Name = Prefisso Then
                                     Exit For
                                 End If
                             End If
@@ -252,28 +252,28 @@ Partial Public Class FrmELFSymbolsCheck
 
 
                     Dim i As Integer
-                    For i = 0 To ElfCaricato.ListaVariabiliElfOriginaleCompatta.Length - 1
-                        If CLng(ElfCaricato.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Address) >= IndirizzoMinimo And CLng(ElfCaricato.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Address) <= IndirizzoMassimo Then
-                            If ElfCaricato.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Name.StartsWith(Prefisso) Then
-                                figliotrovato.Originale.DaDll.Address = ElfCaricato.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Address
-                                figliotrovato.Originale.DaDll.Name = ElfCaricato.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Name
-                                figliotrovato.Originale.DaDll.byteSize = ElfCaricato.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.byteSize
-                                figliotrovato.Originale.DaDll.flagELFVarType = ElfCaricato.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.flagELFVarType
-                                figliotrovato.NewName = ElfCaricato.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Name
-                                figliotrovato.NewNameAddress = ElfCaricato.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Address
+                    For i = 0 To ElfClassObject.ListaVariabiliElfOriginaleCompatta.Length - 1
+                        If CLng(ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Address) >= IndirizzoMinimo And CLng(ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Address) <= IndirizzoMassimo Then
+                            If ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Name.StartsWith(Prefisso) Then
+                                figliotrovato.Originale.DaDll.Address = ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Address
+                                figliotrovato.Originale.DaDll.Name = ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Name
+                                figliotrovato.Originale.DaDll.byteSize = ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.byteSize
+                                figliotrovato.Originale.DaDll.flagELFVarType = ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.flagELFVarType
+                                figliotrovato.NewName = ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Name
+                                figliotrovato.NewNameAddress = ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Address
 
                                 ' A count of zero or less is treated as a single scalar element.
-                                If ElfCaricato.ListaVariabiliElfOriginaleCompatta(i).ArrayElementsCount > 0 Then
-                                    figliotrovato.ArrayElementsCount = ElfCaricato.ListaVariabiliElfOriginaleCompatta(i).ArrayElementsCount
+                                If ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).ArrayElementsCount > 0 Then
+                                    figliotrovato.ArrayElementsCount = ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).ArrayElementsCount
                                 Else
                                     figliotrovato.ArrayElementsCount = 1
                                 End If
 
                                 ' Without a last element, the symbol itself is the last element,
                                 ' so the span equals one element.
-                                If ElfCaricato.ListaVariabiliElfOriginaleCompatta(i).LastName IsNot Nothing Then
-                                    figliotrovato.LastName = ElfCaricato.ListaVariabiliElfOriginaleCompatta(i).LastName
-                                    figliotrovato.LastNameAddress = ElfCaricato.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Address
+                                If ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).LastName IsNot Nothing Then
+                                    figliotrovato.LastName = ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).LastName
+                                    figliotrovato.LastNameAddress = ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Address
                                 Else
                                     figliotrovato.LastName = figliotrovato.NewName
                                     figliotrovato.LastNameAddress = figliotrovato.NewNameAddress
@@ -319,7 +319,7 @@ Partial Public Class FrmELFSymbolsCheck
                             lngType = 4
                             blnCaseSensitiveSearch = False
                     End Select
-                    ElfCaricato.Naviga2(Prefisso, blnCaseSensitiveSearch, lngType, FatherEptr, strCurrentName, figliotrovato)
+                    ElfClassObject.Naviga2(Prefisso, blnCaseSensitiveSearch, lngType, FatherEptr, strCurrentName, figliotrovato)
 
 
                     ' The navigated result is added only when a father was found and the navigated

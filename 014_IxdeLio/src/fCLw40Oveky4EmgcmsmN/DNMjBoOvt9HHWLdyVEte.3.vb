@@ -267,7 +267,7 @@ Partial Friend Class frmDeviceEditor
 
         ' Choosing Cancel in the save prompt aborts the close and returns False. Any other answer
         ' lets the close go ahead.
-        If DeviceDataSet.HasChanges() Or ProjectIsModified() Then
+        If DeviceDataSet.HasChanges() Or HasPendingModifications() Then
             If AskSaveProject() = MsgBoxResult.Cancel Then Return False
         End If
 

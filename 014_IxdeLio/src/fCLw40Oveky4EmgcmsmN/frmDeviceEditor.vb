@@ -46,11 +46,10 @@ Partial Friend Class frmDeviceEditor
 
         EnableAutomaticValidation = True
 
-        IsModified = False
+        DeviceModified = False
 
         LogEvent("inizio load", False)
 
-        DataModified = False
 
         Dim g As Graphics = Me.CreateGraphics()
 
