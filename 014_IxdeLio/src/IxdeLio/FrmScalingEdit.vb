@@ -366,7 +366,7 @@ Public Class FrmScalingEdit
     Public Sub RicalcolaMinMaxAlVariareDiUnParametroDiScalatura(ByVal IDScalatura As String)
 
 
-        For Each TAB As System.Data.DataTable In ModuloDati.DataSetDati.Tables
+        For Each TAB As System.Data.DataTable In DeviceDataSet.Tables
 
             ' This table also has "Calibration" in its name but holds the scalings themselves, not
             ' rows that refer to one.
@@ -577,7 +577,7 @@ Public Class FrmScalingEdit
         ' Callers that disable the form while filling fields get no preview until they re-enable
         ' it and call again.
         If Enabled = False Then Exit Sub
-        If ModuloGenerale.ApplicazioneAvviata = False Then Exit Sub
+        If frmDeviceEditor.Created = False Then Exit Sub
 
         'Prendi dimensione dato
         Dim ByteNum As Byte
@@ -807,8 +807,8 @@ Public Class FrmScalingEdit
         ' leave changes unconfirmed.
         frmS.DatiScalatura.ConfermaModifiche = False
 
-        frmS.ApplicaStileForm(Me)
-        Call CalneZa.EvneZa.Carico_lingua_form(ModuloImpostazioni.LinguaCorrente, ModuloLingue.DizionarioLingue, Me, Me.Name, True)
+        ImpostaControllo(Me)
+        Call CalneZa.EvneZa.Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, Me.Name, True)
 
         ToolTip1.SetToolTip(ScalingPreviewMin, GetLangItem("frmScalingEdit", "TOOLTIP_LIMITSTOSCALING", Nothing))
         ToolTip1.SetToolTip(ScalingPreviewMax, GetLangItem("frmScalingEdit", "TOOLTIP_LIMITSTOSCALING", Nothing))

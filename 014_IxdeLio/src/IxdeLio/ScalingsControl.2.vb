@@ -57,7 +57,7 @@ Partial Public Class ScalingsControl
                     Dim m_idScaling As String = row("ID")
                     If m_idScaling <> "" Then
                         Dim LISTA_SCALING_RELATED_OBJECTS As New List(Of _RelatedScaling)
-                        GET_SCALING_related_objects(OpenProjectData.ProjectData, m_idScaling, LISTA_SCALING_RELATED_OBJECTS)
+                        GET_SCALING_related_objects(DeviceDataSet, m_idScaling, LISTA_SCALING_RELATED_OBJECTS)
                         If LISTA_SCALING_RELATED_OBJECTS.Count > 0 Then
                             rowsAdded = -1
                             For Each Ris As _RelatedScaling In LISTA_SCALING_RELATED_OBJECTS
@@ -143,7 +143,7 @@ Partial Public Class ScalingsControl
                             rowsAdded += 1
                             ' A row is greyed when its descriptor is set but differs from
                             ' ValoreScaling. An empty descriptor counts as matching.
-                            Dim scalingCorretto As Boolean = (Ris.Descriptor = ValoreScaling Or Ris.Descriptor = "")
+                            Dim scalingCorretto As Boolean = (Ris.Descriptor = CommonModule.CurrentCalibrationTypeID Or Ris.Descriptor = "")
                             If Not scalingCorretto Then
                                 ScalingRelatedObjectsList.Rows(rowsAdded).DefaultCellStyle.BackColor = Color.Gray
                             End If
@@ -217,7 +217,7 @@ Partial Public Class ScalingsControl
                 SCALING_LIMIT_BPCOUNT.Text = CType(ScalingsNavigator.BindingSource.Current, DataRowView).Row("EquiSpacedBPCount")
                 SCALING_LIMIT_BPRANGE.Text = CType(ScalingsNavigator.BindingSource.Current, DataRowView).Row("RangeCorrectionModeForEquiSpacedBP")
 
-                mcroScalatura_Formulas_SET_result_text(SCALING_G1, SCALING_O1, SCALING_G2, SCALING_O2, CType(ScalingsNavigator.BindingSource.Current, DataRowView).Row("Type"))
+                frmS.AggiornaDescrizioneScalatura(SCALING_G1, SCALING_O1, SCALING_G2, SCALING_O2, CType(ScalingsNavigator.BindingSource.Current, DataRowView).Row("Type"))
                 blockEvt(sendevt)
             End If
         End If
@@ -225,7 +225,7 @@ Partial Public Class ScalingsControl
 
     Private Sub Scalings_Navigator_Aggiungi_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Scalings_Navigator_Aggiungi.Click
         Dim tableName = "CalibrationScalings"
-        If Not OpenProjectData.ProjectData.Tables.Contains(tableName) Then
+        If Not DeviceDataSet.Tables.Contains(tableName) Then
             Exit Sub
         End If
         Dim G1 As Double = 0
@@ -235,7 +235,7 @@ Partial Public Class ScalingsControl
         ' This ID comes from all-zero gains and offsets and only seeds the edit dialog. It is
         ' recomputed from the edited values once the dialog is confirmed.
         Dim id As String = FORMULA_TEXT_ID_SCALING_get(1, G1, O1, G2, O2, "", 0, 0, 0)
-        Dim row As DataRow = OpenProjectData.ProjectData.Tables(tableName).NewRow
+        Dim row As DataRow = DeviceDataSet.Tables(tableName).NewRow
         row("ID") = id
         row("Type") = 1
         ' LimitType is written as text while the other limit fields are numeric.
@@ -250,17 +250,17 @@ Partial Public Class ScalingsControl
         Dim formScalingEdit As FrmScalingEdit = New FrmScalingEdit
         ' The dialog reads and writes the row through _FormScalingEditor, not through the
         ' instance. The row is not in the table yet, so cancelling leaves the project unchanged.
-        _FormScalingEditor.selectedRow = row
-        _FormScalingEditor.FormType = 1
+        frmS.DatiScalatura.RigaSelezionata = row
+        frmS.DatiScalatura.Modalita = 1
         formScalingEdit.Inizializza()
         ' SuperInsert is switched on only for the dialog's lifetime, and its previous value is put
         ' back afterwards.
-        Dim bSuperInsert As Boolean = mySystemClass.SuperInsert
-        mySystemClass.SuperInsert = True
-        formScalingEdit.ShowDialog(CType(MainForm, IWin32Window))
-        mySystemClass.SuperInsert = bSuperInsert
-        If _FormScalingEditor.FormOK Then
-            id = FORMULA_TEXT_ID_SCALING_get(1, CDbl(_FormScalingEditor.selectedRow("G1")), CDbl(_FormScalingEditor.selectedRow("O1")), CDbl(_FormScalingEditor.selectedRow("G2")), CDbl(_FormScalingEditor.selectedRow("O2")), "", 0, 0, 0)
+        Dim bSuperInsert As Boolean = SharedVars.extern_DialogIsActive
+        SharedVars.extern_DialogIsActive = True
+        formScalingEdit.ShowDialog(frmDeviceEditor)
+        SharedVars.extern_DialogIsActive = bSuperInsert
+        If frmS.DatiScalatura.ConfermaModifiche Then
+            id = FORMULA_TEXT_ID_SCALING_get(1, CDbl(frmS.DatiScalatura.RigaSelezionata("G1")), CDbl(frmS.DatiScalatura.RigaSelezionata("O1")), CDbl(frmS.DatiScalatura.RigaSelezionata("G2")), CDbl(frmS.DatiScalatura.RigaSelezionata("O2")), "", 0, 0, 0)
             Dim inputKey As String = id
             Dim percorsoFileIntero As String
             Dim err As Boolean
@@ -285,11 +285,11 @@ Partial Public Class ScalingsControl
                     Exit Do
                 End If
             Loop
-            _FormScalingEditor.selectedRow("ID") = inputKey
-            OpenProjectData.ProjectData.Tables(tableName).Rows.Add(_FormScalingEditor.selectedRow)
+            frmS.DatiScalatura.RigaSelezionata("ID") = inputKey
+            DeviceDataSet.Tables(tableName).Rows.Add(frmS.DatiScalatura.RigaSelezionata)
             ' The new row was appended last, so Count - 1 selects it when the binding source lists
             ' rows in table order.
-            GetScalingsControl().ScalingsNavigator.BindingSource.Position = OpenProjectData.ProjectData.Tables(tableName).Rows.Count - 1
+            GetScalingsControl().ScalingsNavigator.BindingSource.Position = DeviceDataSet.Tables(tableName).Rows.Count - 1
             AggiornaDatiScaling()
             LoadScalingsSelectors(True)
             AggiornaEditor()
@@ -301,25 +301,25 @@ Partial Public Class ScalingsControl
         ' A scaling must be current here, because the cast fails when the navigator has no current
         ' row. Each limit handler writes the value back and then re-checks the limits.
         Dim eventRow As DataRow = CType(ScalingsNavigator.BindingSource.Current, DataRowView).Row
-        CambiaValore(eventRow, SCALING_LIMIT_CODE, False, "", False, False)
+        frmS.ValidaCampoScalatura(eventRow, SCALING_LIMIT_CODE, False, "", False, False)
         VerificaLimiti()
     End Sub
 
     Private Sub SCALING_LIMIT_MODE_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles SCALING_LIMIT_MODE.TextChanged
         Dim eventRow As DataRow = CType(ScalingsNavigator.BindingSource.Current, DataRowView).Row
-        CambiaValore(eventRow, SCALING_LIMIT_MODE, False, "", False, False)
+        frmS.ValidaCampoScalatura(eventRow, SCALING_LIMIT_MODE, False, "", False, False)
         VerificaLimiti()
     End Sub
 
     Private Sub SCALING_LIMIT_BPCOUNT_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles SCALING_LIMIT_BPCOUNT.TextChanged
         Dim eventRow As DataRow = CType(ScalingsNavigator.BindingSource.Current, DataRowView).Row
-        CambiaValore(eventRow, SCALING_LIMIT_BPCOUNT, False, "", False, False)
+        frmS.ValidaCampoScalatura(eventRow, SCALING_LIMIT_BPCOUNT, False, "", False, False)
         VerificaLimiti()
     End Sub
 
     Private Sub SCALING_LIMIT_BPRANGE_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles SCALING_LIMIT_BPRANGE.TextChanged
         Dim eventRow As DataRow = CType(ScalingsNavigator.BindingSource.Current, DataRowView).Row
-        CambiaValore(eventRow, SCALING_LIMIT_BPRANGE, False, "", False, False)
+        frmS.ValidaCampoScalatura(eventRow, SCALING_LIMIT_BPRANGE, False, "", False, False)
         VerificaLimiti()
     End Sub
 

@@ -269,22 +269,22 @@ sender As Object, e As KeyEventArgs
         R1("O1") = rigaTipo("O1")
         R1("G2") = rigaTipo("G2")
         R1("O2") = rigaTipo("O2")
-        FunLavoro.EditScaling.RigaScala = R1
-        FunLavoro.EditScaling.Modalita = 0
+        frmS.DatiScalatura.RigaSelezionata = R1
+        frmS.DatiScalatura.Modalita = 0
         X.Inizializza()
         ' SelApp is forced to True only while the modal dialog is open, and its previous value is
         ' restored after ShowDialog returns.
-        Dim tempVar As Boolean = CalibrationGraphicBase.SelApp
-        CalibrationGraphicBase.SelApp = True
-        X.ShowDialog(CommonModule.OwnerWindow)
-        CalibrationGraphicBase.SelApp = tempVar
-        If FunLavoro.EditScaling.Confermato Then
+        Dim tempVar As Boolean = SharedVars.extern_DialogIsActive
+        SharedVars.extern_DialogIsActive = True
+        X.ShowDialog(frmDeviceEditor)
+        SharedVars.extern_DialogIsActive = tempVar
+        If frmS.DatiScalatura.ConfermaModifiche Then
             ' Only G1, O1, G2 and O2 are written back on confirm; ID and Type of the stored row
             ' keep their values whatever the dialog did to the copy.
-            DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("G1") = FunLavoro.EditScaling.RigaScala("G1")
-            DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("O1") = FunLavoro.EditScaling.RigaScala("O1")
-            DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("G2") = FunLavoro.EditScaling.RigaScala("G2")
-            DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("O2") = FunLavoro.EditScaling.RigaScala("O2")
+            DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("G1") = frmS.DatiScalatura.RigaSelezionata("G1")
+            DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("O1") = frmS.DatiScalatura.RigaSelezionata("O1")
+            DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("G2") = frmS.DatiScalatura.RigaSelezionata("G2")
+            DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("O2") = frmS.DatiScalatura.RigaSelezionata("O2")
             ' After a confirmed edit the panel is reloaded, the file is marked modified and the
             ' working data is reinitialised, in that order.
             CaricaDatiScala()

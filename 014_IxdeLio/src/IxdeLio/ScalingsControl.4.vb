@@ -160,7 +160,7 @@ Partial Public Class ScalingsControl
         ' Both views are refreshed once, after all edits. Objects moved away no longer appear
         ' under the old scaling.
         AggiornaListaScalingCollegati()
-        IxdeLio.frmDeviceEditor.DisplaySimpleCalTables()
+        frmDeviceEditor.DisplaySimpleCalTables()
     End Sub
     Private Sub ScalingRelatedObjectsList_CellContentClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles ScalingRelatedObjectsList.CellContentClick
 

@@ -21,12 +21,12 @@ Partial Public Class ScalingsControl
         AddHandler RICERCATO_Scaling.Control.PreviewKeyDown, AddressOf Ricerca_PreviewKeyDown
         RICERCATO_Scaling.ToolTipText = RicercaToolTipText
         ImpostaControllo(Me)
-        EvneZa.Carico_lingua_form(SILiveproject, DordaTra, Me, "frmDeviceEditor", True)
+        EvneZa.Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, "frmDeviceEditor", True)
         ScalingsNavigator.Visible = True
-        Scalings_Navigator_Aggiungi.Text = GetLangItem(MivoNex.FormPrincipale.Name, "BUTTON_COMMON_ADD", Nothing)
-        Scalings_Navigator_Elimina.Text = GetLangItem(MivoNex.FormPrincipale.Name, "BUTTON_COMMON_DELETE", Nothing)
-        Scalings_Navigator_EliminaInutilizzati.Text = GetLangItem(MivoNex.FormPrincipale.Name, "BUTTON_COMMON_DELETE_UNUSED", Nothing)
-        MivoNex.ImpostaNavigator(ScalingsNavigator)
+        Scalings_Navigator_Aggiungi.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_ADD", Nothing)
+        Scalings_Navigator_Elimina.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE", Nothing)
+        Scalings_Navigator_EliminaInutilizzati.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE_UNUSED", Nothing)
+        ImpostaNavigator(ScalingsNavigator)
 
     End Sub
 
@@ -62,7 +62,7 @@ Partial Public Class ScalingsControl
     ''' does nothing, so loading or navigating records never marks the document as changed.
     ''' </summary>
     Private Sub SCALINGTYPE_2_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles SCALINGTYPE_2.CheckedChanged
-        If Not MivoNex.editMode Then
+        If Not editMode Then
             Exit Sub
         End If
         Dim CurrentScalingRow As DataRow
@@ -87,7 +87,7 @@ Partial Public Class ScalingsControl
         End If
         ' Reads back the SCALING_TYPE text that was just set, so the panel always matches the
         ' chosen type.
-        aggiornaScalingPanel(SCALING_G1, SCALING_O1, SCALING_G2, SCALING_O2, CInt(SCALING_TYPE.Text))
+        frmS.AggiornaDescrizioneScalatura(SCALING_G1, SCALING_O1, SCALING_G2, SCALING_O2, CInt(SCALING_TYPE.Text))
         schiudiTuttiIComandi()
     End Sub
 
@@ -96,7 +96,7 @@ Partial Public Class ScalingsControl
     ''' both write the same final type, so the second call does not change the row again.
     ''' </summary>
     Private Sub SCALINGTYPE_1_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles SCALINGTYPE_1.CheckedChanged
-        If Not MivoNex.editMode Then
+        If Not editMode Then
             Exit Sub
         End If
         Dim CurrentScalingRow As DataRow
@@ -119,7 +119,7 @@ Partial Public Class ScalingsControl
             Scaling_formula_data_group.Enabled = False
             Scaling_limits_data_group.Enabled = True
         End If
-        aggiornaScalingPanel(SCALING_G1, SCALING_O1, SCALING_G2, SCALING_O2, CInt(SCALING_TYPE.Text))
+        frmS.AggiornaDescrizioneScalatura(SCALING_G1, SCALING_O1, SCALING_G2, SCALING_O2, CInt(SCALING_TYPE.Text))
         schiudiTuttiIComandi()
     End Sub
 
@@ -163,7 +163,7 @@ Partial Public Class ScalingsControl
             ' Quotes are doubled so the filter stays valid, e.g. a'b becomes ID='a''b'.
             Dim filter As String = "ID='" & Replace(nuovonome, "'", "''") & "'"
             ' A True result aborts the rename after message 11, before any table is touched.
-            If creaNuovoCodice("CalibrationScalings", filter, nuovonome, CurrentScaling_ID) Then
+            If uTrovaRecord("CalibrationScalings", filter, nuovonome, CurrentScaling_ID) Then
                 Dim messaggio() As String = {""}
                 Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 11, messaggio)
                 Cursor.Current = cursore
@@ -303,8 +303,8 @@ Partial Public Class ScalingsControl
             Dim Unused As Boolean = True
             Dim messaggio As String = ""
 
-            Dim callinglistarray As New List(Of CollegatoInfo)
-            searchCollegateToScaling(DeviceDataSet, CurrentCalibrationScaling_ID, callinglistarray)
+            Dim callinglistarray As New List(Of _RelatedScaling)
+            GET_SCALING_related_objects(DeviceDataSet, CurrentCalibrationScaling_ID, callinglistarray)
 
             Unused = callinglistarray.Count = 0
 
@@ -313,7 +313,7 @@ Partial Public Class ScalingsControl
                 ' is never -1.
                 Dim nomi_collegati(0 To callinglistarray.Count - 1) As String
                 For cnt As Integer = 0 To callinglistarray.Count - 1
-                    nomi_collegati(cnt) = callinglistarray(cnt).objName
+                    nomi_collegati(cnt) = callinglistarray(cnt).factoryName
                 Next
                 ' Names are joined with single spaces, and the message puts them on a new line.
                 messaggio = Join(nomi_collegati, Chr(32))

@@ -1,0 +1,138 @@
+Imports CalneZa.StringModule
+
+Namespace IxdeLio
+''' <summary>An object that uses a scaling: its table, name, descriptor (calibration type), part (0 value, 1–3 breakpoints) and offset.</summary>
+Public Class _RelatedScaling
+    Public tableName As String
+    Public factoryName As String
+    Public Descriptor As String
+    Public Dimension As Integer
+    Public IndexDim1 As Integer
+    Public ScalingOFFSET As Integer
+End Class
+
+Partial Public Class ScalingsControl
+
+    ''' <summary>False while the panel fills its fields from the row, so the handlers change nothing.</summary>
+    Private editMode As Boolean = True
+
+    ''' <summary>Blocks (True) or frees the handlers; gives back whether they were blocked.</summary>
+    Private Function blockEvt(ByVal blocca As Boolean) As Boolean
+        blockEvt = Not editMode
+        editMode = Not blocca
+    End Function
+
+    ''' <summary>The scaling list shown again from the table, on the current scaling.</summary>
+    Public Sub AggiornaListaScaling()
+        If ScalingsNavigator.BindingSource IsNot Nothing Then ScalingsNavigator.BindingSource.ResetBindings(False)
+        CaricaDatiScala()
+    End Sub
+
+    ''' <summary>A change to the scalings shown on the page and marked for saving.</summary>
+    Private Sub schiudiTuttiIComandi()
+        If saveContinuous Then SetChangedflag(True)
+        AbilitaPulsantiScaling()
+    End Sub
+
+    ''' <summary>The scalings whose ID holds the search text (RICERCATO_Scaling) picked in turn.</summary>
+    Private Sub Ricerca_ScalingDataGridRows()
+        If RICERCATO_Scaling.Text <> "" Then GeneralControlFind(RICERCATO_Scaling.Text, ScalingsNavigator)
+    End Sub
+
+    ''' <summary>The scalings that no channel, virtual channel or calibration object uses, deleted.</summary>
+    Private Sub RemoveUnusedScalings()
+        For Each scalatura As DataRow In DeviceDataSet.Tables("CalibrationScalings").Select()
+            Dim usi As New List(Of _RelatedScaling)
+            GET_SCALING_related_objects(DeviceDataSet, CStr(scalatura("ID")), usi)
+            If usi.Count = 0 Then scalatura.Delete() : saveContinuous = True
+        Next
+        schiudiTuttiIComandi()
+        AggiornaListaScaling()
+    End Sub
+
+End Class
+
+Partial Module CommonModule
+
+    ''' <summary>Each object of the device that uses the scaling idScaling (channels, virtual channels, calibration objects).</summary>
+    Public Sub GET_SCALING_related_objects(ByVal dati As DataSet, ByVal idScaling As String, ByVal lista As List(Of _RelatedScaling))
+        For Each tabella As DataTable In dati.Tables
+            Dim colonne As String() = {}
+            If tabella.TableName = "Channels" Then
+                colonne = {"Channel_ScalingID"}
+            ElseIf tabella.TableName = "VirtualChannels" Then
+                colonne = {"VirtualChannel_ScalingID"}
+            ElseIf tabella.TableName.StartsWith("Calibration") AndAlso tabella.TableName <> "CalibrationScalings" Then
+                colonne = {"Var_ScalingID", "BreakPoint1_ScalingID", "BreakPoint2_ScalingID", "BreakPoint3_ScalingID"}
+            End If
+            For parte As Integer = 0 To colonne.Length - 1
+                If Not tabella.Columns.Contains(colonne(parte)) Then Continue For
+                For Each riga As DataRow In tabella.Rows
+                    If riga.RowState = DataRowState.Deleted OrElse StringaNonNull(riga, colonne(parte)) <> idScaling Then Continue For
+                    Dim usato As New _RelatedScaling With {.tableName = tabella.TableName, .Descriptor = StringaNonNull(riga, "CalibrationTypeID"), .Dimension = parte}
+                    usato.factoryName = StringaNonNull(riga, If(parte = 0, "FactoryName", "BreakPoint" & parte & "_FactoryName"))
+                    If usato.factoryName = "" Then usato.factoryName = StringaNonNull(riga, "FactoryName")
+                    usato.ScalingOFFSET = CInt(Val(StringaNonNull(riga, "TabAdr")))
+                    usato.IndexDim1 = CInt(Val(StringaNonNull(riga, "OffsetByte")))
+                    lista.Add(usato)
+                Next
+            Next
+        Next
+    End Sub
+
+    ''' <summary>True when table nomeTabella holds a row that fits filtro, the row whose ID is idEscluso left aside.</summary>
+    Public Function uTrovaRecord(ByVal nomeTabella As String, ByVal filtro As String, ByVal chiave As String, ByVal idEscluso As String) As Boolean
+        If Not DeviceDataSet.Tables.Contains(nomeTabella) Then Return False
+        For Each riga As DataRow In DeviceDataSet.Tables(nomeTabella).Select(filtro)
+            If idEscluso = "" OrElse StringaNonNull(riga, "ID") <> idEscluso Then Return True
+        Next
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Asks for a name: only the characters of caratteriAmmessi are kept, at most lunghezzaMassima of them;
+    ''' annullato is set when the answer is empty (Cancel).
+    ''' </summary>
+    Public Function InputStringBox(ByVal titolo As String, ByVal messaggio As String, ByVal etichetta As String, ByVal lunghezzaMassima As Integer, ByVal caratteriEsclusi() As String, ByVal predefinito As String, ByVal caratteriAmmessi As String, ByRef annullato As Boolean, ByVal ammettiVuoto As Boolean) As String
+        Dim risposta As String = Microsoft.VisualBasic.Interaction.InputBox(messaggio & vbCrLf & etichetta, titolo, predefinito)
+        Dim pulita As New System.Text.StringBuilder
+        For Each c As Char In risposta
+            If caratteriAmmessi.IndexOf(c) >= 0 AndAlso Array.IndexOf(caratteriEsclusi, CStr(c)) < 0 AndAlso pulita.Length < lunghezzaMassima Then pulita.Append(c)
+        Next
+        annullato = risposta = "" AndAlso Not ammettiVuoto
+        Return pulita.ToString
+    End Function
+
+    ''' <summary>The code in front of " -> " of the item chosen in a list (0 when none).</summary>
+    Public Sub LeggiValoreLista(ByVal lista As ComboBox, ByRef codice As Integer)
+        codice = If(lista.SelectedIndex < 0, 0, CInt(Val(Split(CStr(lista.SelectedItem), " -> ")(0))))
+    End Sub
+
+    ''' <summary>The next row of the navigator (after the current one, wrapping) whose text holds testo, made current.</summary>
+    Public Sub GeneralControlFind(ByVal testo As String, ByVal navigatore As BindingNavigator)
+        Dim fonte As BindingSource = navigatore.BindingSource
+        If fonte Is Nothing OrElse fonte.Count = 0 OrElse testo = "" Then Exit Sub
+        For passo As Integer = 1 To fonte.Count
+            Dim posizione As Integer = (fonte.Position + passo) Mod fonte.Count
+            For Each valore As Object In DirectCast(fonte(posizione), DataRowView).Row.ItemArray
+                If CStr(If(valore Is DBNull.Value, "", valore)).IndexOf(testo, StringComparison.OrdinalIgnoreCase) >= 0 Then
+                    fonte.Position = posizione
+                    Exit Sub
+                End If
+            Next
+        Next
+    End Sub
+
+    ''' <summary>The search boxes take Enter as their own key.</summary>
+    Public Sub Ricerca_PreviewKeyDown(ByVal sender As Object, ByVal e As PreviewKeyDownEventArgs)
+        If e.KeyCode = Keys.Enter Then e.IsInputKey = True
+    End Sub
+
+    Public ReadOnly Property RicercaToolTipText As String
+        Get
+            Return GetLangItem("frmDeviceEditor", "TXT35", Nothing)
+        End Get
+    End Property
+
+End Module
+End Namespace
