@@ -5,7 +5,7 @@ Namespace IxdeLio
 ''' <summary>
 ''' Edits the CalibrationFormulas rows of DEV_TABLE through the BindingSource attached to
 ''' Formulas_Navigator. Every edit goes straight into the row and is followed by CaricaPagina(True)
-''' and SetTabellaDirty().
+''' and SetChangedflag(True).
 ''' </summary>
 Public Class FormulasControl
     ''' <summary>
@@ -138,7 +138,7 @@ Public Class FormulasControl
             End If
 
             ' The table is marked dirty even when the CalibrationFormulas lookup finds no row.
-            SetTabellaDirty()
+            SetChangedflag(True)
             Cursor.Current = cur
             In_SUBMIT_FormulaID = False
             Formulas_Navigator_text.Enabled = Not In_SUBMIT_FormulaID
@@ -173,7 +173,7 @@ Public Class FormulasControl
                 ' only marked Deleted until changes are accepted.
                 CType(row_temp, DataRow).Delete()
                 CaricaPagina(True)
-                SetTabellaDirty()
+                SetChangedflag(True)
                 CambiaRecordSecco()
             End If
         End If
@@ -352,7 +352,7 @@ Public Class FormulasControl
         ' shows table rows in insertion order.
         g_chartino.Formulas_Navigator.BindingSource.Position = DeviceDataSet.Tables.Item(nomeTabella).Rows.Count - 1
         CaricaPagina(True)
-        SetTabellaDirty()
+        SetChangedflag(True)
         CambiaRecordSecco()
     End Sub
     ''' <summary>
@@ -419,7 +419,7 @@ Public Class FormulasControl
         ' Main_Form must be enabled again before CambiaRecordSecco, which returns without doing
         ' anything while Main_Form is disabled.
         frmDeviceEditor.Enabled = True
-        SetTabellaDirty()
+        SetChangedflag(True)
         CambiaRecordSecco()
     End Sub
 
@@ -491,7 +491,7 @@ Public Class FormulasControl
         If CStr(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("Formula")) = g_chartino.FORMULA_CONTENT.Text Then Exit Sub
         CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("Formula") = g_chartino.FORMULA_CONTENT.Text
         CaricaPagina(True)
-        SetTabellaDirty()
+        SetChangedflag(True)
         AggiornaNavigationBar()
     End Sub
 
@@ -500,7 +500,7 @@ Public Class FormulasControl
         If CStr(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("InverseFormula")) = g_chartino.INVERSEFORMULA_CONTENT.Text Then Exit Sub
         CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("InverseFormula") = g_chartino.INVERSEFORMULA_CONTENT.Text
         CaricaPagina(True)
-        SetTabellaDirty()
+        SetChangedflag(True)
         AggiornaNavigationBar()
     End Sub
 
@@ -509,7 +509,7 @@ Public Class FormulasControl
         If CStr(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("Notes")) = g_chartino.FORMULA_NOTES.Text Then Exit Sub
         CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("Notes") = g_chartino.FORMULA_NOTES.Text
         CaricaPagina(True)
-        SetTabellaDirty()
+        SetChangedflag(True)
         AggiornaNavigationBar()
     End Sub
 

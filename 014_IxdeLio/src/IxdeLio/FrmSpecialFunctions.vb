@@ -153,7 +153,7 @@ Public Class FrmSpecialFunctions
 
             If result = MsgBoxResult.Yes Then
                 DeviceDataSet.Tables.Remove("TabDatalogger")
-                Segna_Come_Modificato(True)
+                SetChangedflag(True)
                 ModificheSuFileOPF = True
                 Modifiche_string_OPF += vbCrLf & "TabDatalogger" & " was removed"
                 Aggiungi_stringa_a_LOG_window()
@@ -257,7 +257,7 @@ Public Class FrmSpecialFunctions
 
             CopyTables(ds_new.Tables(nometabella), DeviceDataSet.Tables(nometabella), "")
 
-            Segna_Come_Modificato(True)
+            SetChangedflag(True)
             ModificheSuFileOPF = True
             Modifiche_string_OPF += vbCrLf & nometabella & " was added"
 
@@ -279,11 +279,11 @@ Public Class FrmSpecialFunctions
 
                 End If
                 DeviceDataSet.Tables("ELFData").Rows(0)("ArrayGroupingFlag") = True
-                Segna_Come_Modificato(True)
+                SetChangedflag(True)
             End If
         Else
             DeviceDataSet.Tables("ELFData").Rows(0)("ArrayGroupingFlag") = False
-            Segna_Come_Modificato(True)
+            SetChangedflag(True)
         End If
         ' The image is read back from the data rather than assumed. With more than one ELFData row
         ' it therefore stays off.
@@ -328,7 +328,7 @@ Public Class FrmSpecialFunctions
                 End Try
 
 
-                Segna_Come_Modificato(True)
+                SetChangedflag(True)
                 AutomaticDescriptorSelectorPictureBox.Image = My.Resources.qoff
             Else
                 ' SelectorVariableOffset is the column the on/off state is judged by. The other
@@ -336,7 +336,7 @@ Public Class FrmSpecialFunctions
                 DeviceDataSet.Tables("CalibrationTypes").Columns.Add(AggiungiCampo("SelectorVariableOffset", 10, ""))
                 DeviceDataSet.Tables("CalibrationTypes").Columns.Add(AggiungiCampo("SelectorVariableSize", 4, 0))
                 DeviceDataSet.Tables("CalibrationTypes").Columns.Add(AggiungiCampo("SelectorVariableValue", 4, 0))
-                Segna_Come_Modificato(True)
+                SetChangedflag(True)
                 AutomaticDescriptorSelectorPictureBox.Image = My.Resources.qon
 
             End If
@@ -372,7 +372,7 @@ Public Class FrmSpecialFunctions
 
             If result = MsgBoxResult.Yes Then
                 DeviceDataSet.Tables.Remove("TabOscilloscope")
-                Segna_Come_Modificato(True)
+                SetChangedflag(True)
                 ModificheSuFileOPF = True
                 Modifiche_string_OPF += vbCrLf & "TabOscilloscope" & " was removed"
                 ' The oscilloscope tables are refreshed after both removing and adding
@@ -441,7 +441,7 @@ Public Class FrmSpecialFunctions
         If DeviceDataSet.Tables.Contains("CAN_Id_List") Then
             ' Unlike the datalogger and oscilloscope, this removal asks for no confirmation.
             DeviceDataSet.Tables.Remove("CAN_Id_List")
-            Segna_Come_Modificato(True)
+            SetChangedflag(True)
             ModificheSuFileOPF = True
             Modifiche_string_OPF += vbCrLf & "CAN_Id_List" & " was removed"
             MultiDevicePictureBox.Image = My.Resources.qoff
@@ -468,7 +468,7 @@ Public Class FrmSpecialFunctions
         End If
 
         DeviceDataSet.Tables.Add(t)
-        Segna_Come_Modificato(True)
+        SetChangedflag(True)
         MultiDevicePictureBox.Image = My.Resources.qon
     End Sub
 End Class

@@ -91,7 +91,7 @@ Public Class GroupsControl
                 Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, DictionaryMessageEditor.MSG8, msgboxstring)
             Else
                 Ricordo.Delete()
-                Call SegnalaModificaDati(True)
+                Call SetChangedflag(True)
                 Call AggiornaVisualizzazioneDati()
                 Call OpzioniSalvaStruttura()
                 Call Aggiorna_ListaOggettiCollegatiAQuestoGruppo()
@@ -356,7 +356,7 @@ Public Class GroupsControl
         Call gestioneeditdadatagrid(GROUP_DATAGRID)
         ' Mi aspetto che venga commitata una modifica con aggiornamento di tutto
 
-        Call SegnalaModificaDati(True)
+        Call SetChangedflag(True)
         Call AggiornaVisualizzazioneDati()
         Call gestioneeditdadatagrid2(GROUP_DATAGRID)
         Call OpzioniSalvaStruttura()
@@ -456,7 +456,7 @@ Public Class GroupsControl
             Ricordi(0).BeginEdit()
             Ricordi(0).Item("ID") = nuovoGruppone
             Ricordi(0).EndEdit()
-            Call SegnalaModificaDati(True)
+            Call SetChangedflag(True)
 
         End If
         Call AggiornaVisualizzazioneDati()
@@ -497,7 +497,7 @@ Public Class GroupsControl
 
         DeviceDataSet.Tables("Groups").Rows.Add(insRic)
 
-        Call SegnalaModificaDati(True)
+        Call SetChangedflag(True)
         Call AggiornaVisualizzazioneDati()
         Call CaricaImpostazioniDataGrid()
         Call OpzioniSalvaStruttura()
@@ -618,7 +618,7 @@ Public Class GroupsControl
             Ricordi(0).BeginEdit()
             Ricordi(0).Item("Visible") = nuovovalore
             Ricordi(0).EndEdit()
-            Call SegnalaModificaDati(True)
+            Call SetChangedflag(True)
         End If
         Call AggiornaVisualizzazioneDati()
         Call gestioneeditdadatagrid2(GROUP_DATAGRID)
@@ -673,7 +673,7 @@ Public Class GroupsControl
                     ' deletion, and detaches the deleted row. The change is flagged through
                     ' SegnalaModificaDati and NeedToBeSavedDBSet instead.
                     DeviceDataSet.AcceptChanges()   ' Chiude l'operazione di patch da Default a VO
-                    Call SegnalaModificaDati(True)
+                    Call SetChangedflag(True)
                     NeedToBeSavedDBSet = True
                     LOGGING_STRING += vbCrLf + "Groups Delete " + GroupID
                     ph = True
@@ -1095,7 +1095,7 @@ Tabella_ricerca_ricordo4:
         ricordo("GroupID") = stringfinale.ToUpper
 
         ricordo.EndEdit()
-        Call SegnalaModificaDati(True)
+        Call SetChangedflag(True)
     End Sub
 
     ''' <summary>
@@ -1130,7 +1130,7 @@ Tabella_ricerca_ricordo4:
             stringFinale = Join(laStringa, ";")
             ricordo("GroupID") = stringFinale.ToUpper
             ricordo.EndEdit()
-            Call SegnalaModificaDati(True)
+            Call SetChangedflag(True)
 
         End If
 
@@ -1156,7 +1156,7 @@ Tabella_ricerca_ricordo4:
         DeviceDataSet.Tables("Groups").Clear()
         CopyTables(nuovatabella, DeviceDataSet.Tables("Groups"), "")
         DeviceDataSet.Tables("Groups").DefaultView.Sort = nomecolonna
-        Call SegnalaModificaDati(True)
+        Call SetChangedflag(True)
         ' AcceptChanges clears the Added state the refill leaves on every row.
         ' SegnalaModificaDati, just above, is what marks the data as changed.
         DeviceDataSet.Tables("Groups").AcceptChanges()

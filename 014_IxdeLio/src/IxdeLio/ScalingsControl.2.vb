@@ -290,7 +290,7 @@ Partial Public Class ScalingsControl
             ' The new row was appended last, so Count - 1 selects it when the binding source lists
             ' rows in table order.
             GetScalingsControl().ScalingsNavigator.BindingSource.Position = DeviceDataSet.Tables(tableName).Rows.Count - 1
-            AggiornaDatiScaling()
+            CaricaDatiScala()
             LoadScalingsSelectors(True)
             AggiornaEditor()
             AbilitaPulsantiScaling()
@@ -351,7 +351,7 @@ Partial Public Class ScalingsControl
         End If
     End Sub
     Private Sub AbilitaPulsantiScaling()
-        If GetDeviceEditor() IsNot Nothing Then
+        If frmDeviceEditor IsNot Nothing Then
             If GetScalingsControl().ScalingsNavigator IsNot Nothing Then
                 If GetScalingsControl().ScalingsNavigator.BindingSource IsNot Nothing Then
                     ' Delete, delete-unused, edit and rename are enabled only while at least one

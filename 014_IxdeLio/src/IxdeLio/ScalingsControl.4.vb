@@ -10,7 +10,7 @@ Partial Public Class ScalingsControl
     ''' </summary>
     Private Sub ScalingRelatedObjectsList_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ScalingRelatedObjectsList.MouseDown
         If e.Button = Windows.Forms.MouseButtons.Right Then
-            If PermissionManager.Write Then
+            If SharedVars.MyAlterParameter = EvmeLor.AlterDeviceEnum.CanAlterDevice Then
                 If ScalingsNavigator IsNot Nothing Then
                     If ScalingsNavigator.BindingSource IsNot Nothing Then
                         If ScalingRelatedObjectsList.SelectedCells.Count > 0 Then
@@ -81,7 +81,7 @@ Partial Public Class ScalingsControl
                                     ' Channel and virtual channel rows instead get their checksum
                                     ' updated.
                                     frmDeviceEditor.SetEditedFromRow(row)
-                                    frmDeviceEditor.SetEdited(True)
+                                    SetChangedflag(True)
                                 End If
                             Next
                         End If
@@ -94,7 +94,7 @@ Partial Public Class ScalingsControl
                                     row("BreakPoint1_ScalingID") = scalatura
                                     row.EndEdit()
                                     frmDeviceEditor.SetEditedFromRow(row)
-                                    frmDeviceEditor.SetEdited(True)
+                                    SetChangedflag(True)
                                 End If
                             Next
                         End If
@@ -107,7 +107,7 @@ Partial Public Class ScalingsControl
                                     row("BreakPoint2_ScalingID") = scalatura
                                     row.EndEdit()
                                     frmDeviceEditor.SetEditedFromRow(row)
-                                    frmDeviceEditor.SetEdited(True)
+                                    SetChangedflag(True)
                                 End If
                             Next
                         End If
@@ -120,7 +120,7 @@ Partial Public Class ScalingsControl
                                     row("BreakPoint3_ScalingID") = scalatura
                                     row.EndEdit()
                                     frmDeviceEditor.SetEditedFromRow(row)
-                                    frmDeviceEditor.SetEdited(True)
+                                    SetChangedflag(True)
                                 End If
                             Next
                         End If
@@ -138,7 +138,7 @@ Partial Public Class ScalingsControl
                         ' The checksum is recomputed after EndEdit so that it includes the new
                         ' scaling ID.
                         UpdateChannelCheckSum(True, row, DeviceDataSet, False)
-                        frmDeviceEditor.SetEdited(True)
+                        SetChangedflag(True)
                     End If
                 Next
             ElseIf tableName = "VirtualChannels" Then
@@ -152,7 +152,7 @@ Partial Public Class ScalingsControl
                         row("VirtualChannel_ScalingID") = scalatura
                         row.EndEdit()
                         UpdateVirtualChannelCheckSum(True, row, DeviceDataSet, False)
-                        frmDeviceEditor.SetEdited(True)
+                        SetChangedflag(True)
                     End If
                 Next
             End If

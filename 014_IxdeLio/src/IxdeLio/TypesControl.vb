@@ -55,7 +55,7 @@ Public Class TypesControl
 
         Dim Annullato As Boolean
         Dim CalibrationTypeNewId As String
-        Dim CalibrationTypeOldId As String = WorkingCalibrationTypeID
+        Dim CalibrationTypeOldId As String = CurrentCalibrationTypeID
 
         ' Verifica che nome sia sintatticamente corretto
         ' Se id già esiste, non esce finche non inserito nome diverso o cancel
@@ -111,8 +111,8 @@ Public Class TypesControl
 
         SetModified(True)
         Tabella_WorkingIndex_Aggiorna()
-        ' WorkingCalibrationTypeID is cleared after the rename, before the header is refreshed.
-        WorkingCalibrationTypeID = ""
+        ' CurrentCalibrationTypeID is cleared after the rename, before the header is refreshed.
+        CurrentCalibrationTypeID = ""
         AggiornaHeader()
         Me.Enabled = True
 

@@ -260,7 +260,7 @@ Public Class VirtualChannelsControl
                                 Select_and_Scroll_first_Row(VIRTUALCHANNELS_ALL)
 
                                 DeviceDataSet.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE)(ItemProperty.Name) = VALORE
-                                ImpostaSuModificatoImpostazioniLinguaDatiCorrenti(True)
+                                SetChangedflag(True)
                                 DIM_REALE_TABELLEBase()
                                 Carica_RIGHE_DATAGRAND_ORDINABILE(VIRTUALCHANNELS_ALL)
 
@@ -278,7 +278,7 @@ Public Class VirtualChannelsControl
 
                             If OK_leggiCONTROLLO Then
 
-                                ImpostaSuModificatoImpostazioniLinguaDatiCorrenti(True)
+                                SetChangedflag(True)
                                 Select_and_Scroll_first_Row(VIRTUALCHANNELS_ALL)
                                 DIM_REALE_TABELLEBase()
                                 Carica_RIGHE_DATAGRAND_ORDINABILE(VIRTUALCHANNELS_ALL)
@@ -862,7 +862,7 @@ Public Class VirtualChannelsControl
             Tabs_Translation(MODALITA_ESPERTO)
 
             DIM_REALE_TABELLE_IMPOSTAZIONI_LINGUA()
-            ImpostaSuModificatoImpostazioniLinguaDatiCorrenti(True)
+            SetChangedflag(True)
 
             ' Edit mode is switched on only while the changes are accepted, and the previous state
             ' returned here is restored right after. Delete and inherit follow the same pattern.
@@ -914,7 +914,7 @@ Public Class VirtualChannelsControl
         ' griglia
         If PERMETTI_CARICA_TABELLE_ Then
             Select_and_Scroll_first_Row(VIRTUALCHANNELS_ALL)
-            ImpostaSuModificatoImpostazioniLinguaDatiCorrenti(True)
+            SetChangedflag(True)
 
             ' Edits to checkbox cells also run the recipe copy and link recovery. Other edits only
             ' recompute the table sizes.
@@ -995,7 +995,7 @@ Public Class VirtualChannelsControl
         DataSetUtilitiesModule.SortDataTable(dt_sorgente, PIPPO, " ASC")
         DeviceDataSet.Tables("VirtualChannels").Clear()
         DataSetUtilitiesModule.CopyTables(dt_sorgente, DeviceDataSet.Tables("VirtualChannels"), "")
-        ImpostaSuModificatoImpostazioniLinguaDatiCorrenti(True)
+        SetChangedflag(True)
         ' Accepting changes stops the re-inserted rows from appearing as added. The device is
         ' marked modified separately on the line above.
         DeviceDataSet.Tables("VirtualChannels").AcceptChanges()
@@ -1237,11 +1237,11 @@ Public Class VirtualChannelsControl
             vecchioStatoEdita = IMPOSTA_EDITA_TABELLE(True)
             DeviceDataSet.Tables("VirtualChannels").AcceptChanges()
             IMPOSTA_EDITA_TABELLE(vecchioStatoEdita)
-            ImpostaSuModificatoImpostazioniLinguaDatiCorrenti(True)
+            SetChangedflag(True)
             DIM_REALE_TABELLEBase()
             AGGIORNA_ELENCO_CANALI()
             seleziona_dimensioni_datagrand_3colonne_sinistra()
-            ImpostaSuModificatoImpostazioniLinguaDatiCorrenti(True)
+            SetChangedflag(True)
             DIM_REALE_TABELLEBase()
             Form_Build_IMPOSTAZIONI_LINGUA_and_Recipes()
             Tabs_Translation(MODALITA_ESPERTO)
@@ -1421,7 +1421,7 @@ Public Class VirtualChannelsControl
                 Call_LeggiPropertyInDeviceEditorCSectionGridView(MODALITA_ESPERTO, DeviceDataSet.Tables("VirtualChannels").Rows(rigaDestinazione), OK_leggiCONTROLLO)
             Next
 
-            ImpostaSuModificatoImpostazioniLinguaDatiCorrenti(True)
+            SetChangedflag(True)
             vecchioStatoEdita = IMPOSTA_EDITA_TABELLE(True)
             DeviceDataSet.Tables("VirtualChannels").AcceptChanges()
             IMPOSTA_EDITA_TABELLE(vecchioStatoEdita)

@@ -1,0 +1,64 @@
+Imports CalneZa.StringModule
+
+Namespace IxdeLio
+''' <summary>The editor's state and helpers that its panels share.</summary>
+Partial Module CommonModule
+
+    ''' <summary>The descriptor (CalibrationTypes ID) the panels work on.</summary>
+    Public CurrentCalibrationTypeID As String = ""
+
+    ''' <summary>Set by a panel's change that the data set does not show (a row deleted and accepted, a setting); Save clears it.</summary>
+    Public DeviceChanged As Boolean
+
+    ''' <summary>Marks the device as changed (or saved, False).</summary>
+    Public Sub SetChangedflag(ByVal modificato As Boolean)
+        DeviceChanged = modificato
+    End Sub
+
+    Public Function HasPendingModifications() As Boolean
+        Return DeviceChanged
+    End Function
+
+    ''' <summary>The screen's scale against 96 dpi, by which the panels size their rows.</summary>
+    Public ReadOnly Property ScaleFactor As Single
+        Get
+            Using g As Graphics = Graphics.FromHwnd(IntPtr.Zero)
+                Return g.DpiX / 96.0F
+            End Using
+        End Get
+    End Property
+
+    ''' <summary>The scalings' limits are managed when the device has a limits table.</summary>
+    Public ReadOnly Property GestioneLimiti As Boolean
+        Get
+            Return DeviceDataSet IsNot Nothing AndAlso DeviceDataSet.Tables.Contains("CalibrationLimits")
+        End Get
+    End Property
+
+    ''' <summary>A panel or dialog of the editor given the editor's colours.</summary>
+    Public Sub ImpostaControllo(ByVal controllo As Control)
+        controllo.BackColor = SystemColors.Control
+        controllo.ForeColor = SystemColors.ControlText
+    End Sub
+
+    ''' <summary>A navigator given its list when the window has not bound it yet.</summary>
+    Public Sub ImpostaNavigator(ByVal navigatore As BindingNavigator)
+        If navigatore.BindingSource Is Nothing Then navigatore.BindingSource = New BindingSource
+    End Sub
+
+    ''' <summary>
+    ''' A scaling's ID made from its formula: its four numbers (a point as P, a minus as M) joined by "_", e.g. 1_0_0_1;
+    ''' for a limits scaling (tipo 2) the limit type in front.
+    ''' </summary>
+    Public Function FORMULA_TEXT_ID_SCALING_get(ByVal tipo As Integer, ByVal g1 As Double, ByVal o1 As Double, ByVal g2 As Double, ByVal o2 As Double, ByVal nome As String, ByVal limitType As Integer, ByVal limitMode As Integer, ByVal bpCount As Integer) As String
+        If nome <> "" Then Return nome
+        Dim parti As New List(Of String)
+        If tipo = 2 Then parti.Add("L" & limitType)
+        For Each numero As Double In New Double() {g1, o1, g2, o2}
+            parti.Add(NUM_to_STRINGA_decimali_significativi(numero, 6, ".").Replace(".", "P").Replace("-", "M"))
+        Next
+        Return String.Join("_", parti)
+    End Function
+
+End Module
+End Namespace
