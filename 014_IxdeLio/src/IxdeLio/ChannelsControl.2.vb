@@ -178,7 +178,7 @@ Partial Public Class ChannelsControl
                                     LimitaAlCampoNumerico(wCanDati, wPrevForeColor, wPrevBackColor)
                                     wCanDati = NUM_to_STRINGA_decimali_significativi(Val(wCanDati), 10, ".")
 
-                                    CurrentChannelsControl().ChannelsBar.ChangeItem(itemNumber, Nothing, wCanDati, Nothing, Nothing, Nothing, wPrevForeColor, wPrevBackColor, Double.NaN, Double.NaN, Nothing)
+                                    GetChannelsControl().ChannelsBar.ChangeItem(itemNumber, Nothing, wCanDati, Nothing, Nothing, Nothing, wPrevForeColor, wPrevBackColor, Double.NaN, Double.NaN, Nothing)
 
                                 Case Else
 
@@ -202,7 +202,7 @@ Partial Public Class ChannelsControl
                                             Case "MinGraph", "MaxGraph"
                                                 wCanDati = NUM_to_STRINGA_decimali_significativi(Val(wCanDati), 10, ".")
                                         End Select
-                                        CurrentChannelsControl().ChannelsBar.ChangeItem(itemNumber, Nothing, wCanDati, Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+                                        GetChannelsControl().ChannelsBar.ChangeItem(itemNumber, Nothing, wCanDati, Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
                                     End If
                             End Select
 
@@ -269,7 +269,7 @@ Partial Public Class ChannelsControl
 
                     ' Runs for every named, enabled item, even when index-change handling is
                     ' disabled, so the panel is refilled from the current row.
-                    SelectedRowsGridDatiChange(CurrentChannelsControl().IndiceRecordCanaleCorrenteBase0, False)
+                    SelectedRowsGridDatiChange(GetChannelsControl().IndiceRecordCanaleCorrenteBase0, False)
 
                 End If
 
@@ -293,7 +293,7 @@ Partial Public Class ChannelsControl
         Dim overflow As Boolean
         Dim valBin As ULong
 
-        nByte = CInt(DeviceDataSet.Tables("Channels").Rows(CurrentChannelsControl().IndiceRecordCanaleCorrenteBase0).Item("NByteSingleValue"))
+        nByte = CInt(DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0).Item("NByteSingleValue"))
         conv = New ScaleConverter(Val(CanDatiG1.Text), Val(CanDatiO1.Text), Val(CanDatiG2.Text), Val(CanDatiO2.Text), 1.0, 0.0, 1, 0, 0, 0, 0)
 
         If TipoDatoInVirgolaMobile() Then
@@ -328,10 +328,10 @@ Partial Public Class ChannelsControl
         OLDindiceCorrenteBase0 = IndiceCorrenteBase0()
 
 
-        ClearNeedListChild(CurrentChannelsControl().CHANNELS_ALL)
+        ClearNeedListChild(GetChannelsControl().CHANNELS_ALL)
         ' The control stays hidden while the Channels table is reloaded and reselected, and is
         ' shown again only after the save.
-        CurrentChannelsControl().Visible = False
+        GetChannelsControl().Visible = False
         wStringaTempo = baseEndInit(wDataRiferimento)
         CaricaDB_SuCMemTable(wStringaTempo, False, True, "Channels", True, True)
 
@@ -355,9 +355,9 @@ Partial Public Class ChannelsControl
 
 
         UpdateDB()
-        SD10s_CHANNELS_UPDATENEEDLIST_ALL(CurrentChannelsControl().CHANNELS_ALL)
-        FormAndControlModule.CorreggiRappresentazioneVerticalScrollBarDataGridView(CurrentChannelsControl().CHANNELS_ALL)
-        CurrentChannelsControl().Visible = True
+        SD10s_CHANNELS_UPDATENEEDLIST_ALL(GetChannelsControl().CHANNELS_ALL)
+        FormAndControlModule.CorreggiRappresentazioneVerticalScrollBarDataGridView(GetChannelsControl().CHANNELS_ALL)
+        GetChannelsControl().Visible = True
 
     End Sub
 

@@ -27,12 +27,12 @@ Partial Public Class ChannelsControl
             If (IndiceRecordCanaleCorrenteBase0 >= 0) Then
                 Dim SetModified As Boolean
                 PasswordManagement.AddPropertyChanged(TrackPropertyChanges, _
-                                          DeviceDataSet.Tables("Channels").Rows(CanaleCorrente0.IndiceRecordCanaleCorrenteBase0), _
+                                          DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0), _
                                           DeviceDataSet, _
                                           SetModified)
                 ' The sample refresh runs only when the tracking call reports a change.
                 If SetModified Then
-                    ProgramProperties.PuntaTivu_Sample(CanaleCorrente0.IndiceRecordCanaleCorrenteBase0, False)
+                    ProgramProperties.PuntaTivu_Sample(GetChannelsControl().IndiceRecordCanaleCorrenteBase0, False)
                 End If
             End If
 
@@ -47,12 +47,12 @@ Partial Public Class ChannelsControl
                 If (IndiceRecordCanaleCorrenteBase0 >= 0) Then
                     Dim SetModified As Boolean
                     PasswordManagement.AddPropertyChanged(TrackPropertyChanges, _
-                                              DeviceDataSet.Tables("Channels").Rows(CanaleCorrente0.IndiceRecordCanaleCorrenteBase0), _
+                                              DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0), _
                                               DeviceDataSet, _
                                               SetModified)
                     ' The sample refresh runs only when the tracking call reports a change.
                     If SetModified Then
-                        ProgramProperties.PuntaTivu_Sample(CanaleCorrente0.IndiceRecordCanaleCorrenteBase0, False)
+                        ProgramProperties.PuntaTivu_Sample(GetChannelsControl().IndiceRecordCanaleCorrenteBase0, False)
                     End If
                 End If
             End If
@@ -126,7 +126,7 @@ Partial Public Class ChannelsControl
 
         ' Type is read before the index check below, so the current row of CanaleCorrente0 must
         ' exist when this runs. Val turns non-numeric text into 0.
-        Dim OldChannelType As Int32 = CInt(Val(DeviceDataSet.Tables("Channels").Rows(CanaleCorrente0.IndiceRecordCanaleCorrenteBase0)("Type")))
+        Dim OldChannelType As Int32 = CInt(Val(DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0)("Type")))
         Dim LowOrderOldChannelType As Int32 = OldChannelType And &HFF
 
         ' Type packs two fields: the conversion type in the high byte and the data type in the low
@@ -182,14 +182,14 @@ Partial Public Class ChannelsControl
                 ' The cases are the products for index 0 and 1, so only those two conversion types
                 ' pass True to group 2.
                 Case 0, 256
-                    CanaleCorrente0.ChannelsBar.ChangeGroup(2, Nothing, True, Nothing)
+                    GetChannelsControl().ChannelsBar.ChangeGroup(2, Nothing, True, Nothing)
                 Case Else
-                    CanaleCorrente0.ChannelsBar.ChangeGroup(2, Nothing, False, Nothing)
+                    GetChannelsControl().ChannelsBar.ChangeGroup(2, Nothing, False, Nothing)
             End Select
         End If
     End Sub
     Public Sub SelDataType_SelectedIndexChanged_Code(ByVal SelDataTypeIndex As Integer)
-        Dim OldChannelType As Int32 = CInt(Val(DeviceDataSet.Tables("Channels").Rows(CanaleCorrente0.IndiceRecordCanaleCorrenteBase0)("Type")))
+        Dim OldChannelType As Int32 = CInt(Val(DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0)("Type")))
         ' This mask keeps the high byte, the conversion type, despite the variable's name. For
         ' example, old Type 517 (&H205) with SelDataTypeIndex 3 gives &H200 Or 3 = 515.
         Dim LowOrderOldChannelType As Int32 = OldChannelType And &HFF00

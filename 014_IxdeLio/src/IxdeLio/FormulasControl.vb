@@ -185,10 +185,10 @@ Public Class FormulasControl
     ''' </summary>
     Private Sub AggiornaNavigationBar()
         If Formulas_Navigator.BindingSource IsNot Nothing Then
-            Formulas_Navigator_Elimina.Enabled = (g_chartino.Formulas_Navigator.BindingSource.Count > 0)
-            Formulas_Navigator_EliminaInutilizzati.Enabled = (g_chartino.Formulas_Navigator.BindingSource.Count > 0)
-            BUTTON_CHANGEFormulaNAME.Enabled = (g_chartino.Formulas_Navigator.BindingSource.Count > 0)
-            If g_chartino.Formulas_Navigator.BindingSource.Count = 0 Then
+            Formulas_Navigator_Elimina.Enabled = (GetFormulasControl().Formulas_Navigator.BindingSource.Count > 0)
+            Formulas_Navigator_EliminaInutilizzati.Enabled = (GetFormulasControl().Formulas_Navigator.BindingSource.Count > 0)
+            BUTTON_CHANGEFormulaNAME.Enabled = (GetFormulasControl().Formulas_Navigator.BindingSource.Count > 0)
+            If GetFormulasControl().Formulas_Navigator.BindingSource.Count = 0 Then
                 FORMULA_ID.Text = ""
                 FORMULA_CONTENT.Enabled = False
                 FORMULA_NOTES.Enabled = False
@@ -350,7 +350,7 @@ Public Class FormulasControl
         DeviceDataSet.Tables.Item(nomeTabella).Rows.Add(lVarNewRow)
         ' Setting Position to the last table index selects the new row only while the binding list
         ' shows table rows in insertion order.
-        g_chartino.Formulas_Navigator.BindingSource.Position = DeviceDataSet.Tables.Item(nomeTabella).Rows.Count - 1
+        GetFormulasControl().Formulas_Navigator.BindingSource.Position = DeviceDataSet.Tables.Item(nomeTabella).Rows.Count - 1
         CaricaPagina(True)
         SetChangedflag(True)
         CambiaRecordSecco()
@@ -368,9 +368,9 @@ Public Class FormulasControl
             If Formulas_Navigator.BindingSource IsNot Nothing Then
                 If Formulas_Navigator.BindingSource.List.Count > 0 Then
 
-                    g_chartino.FORMULA_CONTENT.Text = StringaNonNull(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row, "Formula")
-                    g_chartino.INVERSEFORMULA_CONTENT.Text = StringaNonNull(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row, "InverseFormula")
-                    g_chartino.FORMULA_NOTES.Text = StringaNonNull(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row, "Notes")
+                    GetFormulasControl().FORMULA_CONTENT.Text = StringaNonNull(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row, "Formula")
+                    GetFormulasControl().INVERSEFORMULA_CONTENT.Text = StringaNonNull(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row, "InverseFormula")
+                    GetFormulasControl().FORMULA_NOTES.Text = StringaNonNull(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row, "Notes")
 
                 End If
             End If
@@ -488,8 +488,8 @@ Public Class FormulasControl
         If Formulas_Navigator.BindingSource.Current Is Nothing Then Exit Sub
         ' Returning when the text already equals the row value keeps the fields loaded by
         ' CambiaRecordSecco from rewriting the row or marking the table dirty.
-        If CStr(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("Formula")) = g_chartino.FORMULA_CONTENT.Text Then Exit Sub
-        CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("Formula") = g_chartino.FORMULA_CONTENT.Text
+        If CStr(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("Formula")) = GetFormulasControl().FORMULA_CONTENT.Text Then Exit Sub
+        CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("Formula") = GetFormulasControl().FORMULA_CONTENT.Text
         CaricaPagina(True)
         SetChangedflag(True)
         AggiornaNavigationBar()
@@ -497,8 +497,8 @@ Public Class FormulasControl
 
     Private Sub INVERSEFORMULA_CONTENT_TextChanged(sender As Object, e As EventArgs) Handles INVERSEFORMULA_CONTENT.TextChanged
         If Formulas_Navigator.BindingSource.Current Is Nothing Then Exit Sub
-        If CStr(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("InverseFormula")) = g_chartino.INVERSEFORMULA_CONTENT.Text Then Exit Sub
-        CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("InverseFormula") = g_chartino.INVERSEFORMULA_CONTENT.Text
+        If CStr(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("InverseFormula")) = GetFormulasControl().INVERSEFORMULA_CONTENT.Text Then Exit Sub
+        CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("InverseFormula") = GetFormulasControl().INVERSEFORMULA_CONTENT.Text
         CaricaPagina(True)
         SetChangedflag(True)
         AggiornaNavigationBar()
@@ -506,8 +506,8 @@ Public Class FormulasControl
 
     Private Sub Formula_Notes_TextChanged(sender As Object, e As EventArgs) Handles FORMULA_NOTES.TextChanged
         If Formulas_Navigator.BindingSource.Current Is Nothing Then Exit Sub
-        If CStr(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("Notes")) = g_chartino.FORMULA_NOTES.Text Then Exit Sub
-        CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("Notes") = g_chartino.FORMULA_NOTES.Text
+        If CStr(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("Notes")) = GetFormulasControl().FORMULA_NOTES.Text Then Exit Sub
+        CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("Notes") = GetFormulasControl().FORMULA_NOTES.Text
         CaricaPagina(True)
         SetChangedflag(True)
         AggiornaNavigationBar()
@@ -543,53 +543,53 @@ Public Class FormulasControl
                 Select Case CStr(FormulaRelatedObjectsList.CurrentRow.Cells.Item("TableName").Value)
                     Case "Channels"
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageChannels")
-                        For i As Integer = 0 To g_Channels.ChannelsNavigator.BindingSource.Count - 1
-                            Dim row As DataRow = CType(g_Channels.ChannelsNavigator.BindingSource.List(i), DataRowView).Row
+                        For i As Integer = 0 To GetChannelsControl().ChannelsNavigator.BindingSource.Count - 1
+                            Dim row As DataRow = CType(GetChannelsControl().ChannelsNavigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("TabAdr")) = offset_add Then
-                                g_Channels.ChannelsNavigator.BindingSource.Position = i
+                                GetChannelsControl().ChannelsNavigator.BindingSource.Position = i
                                 Exit For
                             End If
                         Next
                     Case "CalibrationValues"
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationValues")
-                        For i As Integer = 0 To g_Values.Values_Navigator.BindingSource.Count - 1
-                            Dim row As DataRow = CType(g_Values.Values_Navigator.BindingSource.List(i), DataRowView).Row
+                        For i As Integer = 0 To GetCalibrationValuesControl().Values_Navigator.BindingSource.Count - 1
+                            Dim row As DataRow = CType(GetCalibrationValuesControl().Values_Navigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("OffsetByte")) = offset_add Then
-                                g_Values.Values_Navigator.BindingSource.Position = i
+                                GetCalibrationValuesControl().Values_Navigator.BindingSource.Position = i
                                 Exit For
                             End If
                         Next
                     Case "CalibrationCurves"
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCurves")
-                        For i As Integer = 0 To g_Curves.MyNavigator.BindingSource.Count - 1
-                            Dim row As DataRow = CType(g_Curves.MyNavigator.BindingSource.List(i), DataRowView).Row
+                        For i As Integer = 0 To GetCalibrationCurvesControl().MyNavigator.BindingSource.Count - 1
+                            Dim row As DataRow = CType(GetCalibrationCurvesControl().MyNavigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("OffsetByte")) = offset_add Then
-                                g_Curves.MyNavigator.BindingSource.Position = i
-                                g_Curves.ArrayTabControl.SelectedTab = g_Curves.ArrayTabControl.Tabs(DimensionIndexToTabIndex(Dimension_Index))
+                                GetCalibrationCurvesControl().MyNavigator.BindingSource.Position = i
+                                GetCalibrationCurvesControl().ArrayTabControl.SelectedTab = GetCalibrationCurvesControl().ArrayTabControl.Tabs(DimensionIndexToTabIndex(Dimension_Index))
                                 Exit For
                             End If
                         Next
                     Case "CalibrationMaps"
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationMaps")
-                        For i As Integer = 0 To g_Maps.MyNavigator.BindingSource.Count - 1
-                            Dim row As DataRow = CType(g_Maps.MyNavigator.BindingSource.List(i), DataRowView).Row
+                        For i As Integer = 0 To GetCalibrationMapsControl().MyNavigator.BindingSource.Count - 1
+                            Dim row As DataRow = CType(GetCalibrationMapsControl().MyNavigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("OffsetByte")) = offset_add Then
-                                g_Maps.MyNavigator.BindingSource.Position = i
-                                g_Maps.ArrayTabControl.SelectedTab = g_Maps.ArrayTabControl.Tabs(DimensionIndexToTabIndex(Dimension_Index))
+                                GetCalibrationMapsControl().MyNavigator.BindingSource.Position = i
+                                GetCalibrationMapsControl().ArrayTabControl.SelectedTab = GetCalibrationMapsControl().ArrayTabControl.Tabs(DimensionIndexToTabIndex(Dimension_Index))
                                 Exit For
                             End If
                         Next
                     Case "CalibrationCuboids"
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCuboids")
-                        For i As Integer = 0 To g_Cuboids.MyNavigator.BindingSource.Count - 1
-                            Dim row As DataRow = CType(g_Cuboids.MyNavigator.BindingSource.List(i), DataRowView).Row
+                        For i As Integer = 0 To GetCalibrationCuboidsControl().MyNavigator.BindingSource.Count - 1
+                            Dim row As DataRow = CType(GetCalibrationCuboidsControl().MyNavigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("OffsetByte")) = offset_add Then
-                                g_Cuboids.MyNavigator.BindingSource.Position = i
-                                g_Cuboids.ArrayTabControl.SelectedTab = g_Cuboids.ArrayTabControl.Tabs(DimensionIndexToTabIndex(Dimension_Index))
+                                GetCalibrationCuboidsControl().MyNavigator.BindingSource.Position = i
+                                GetCalibrationCuboidsControl().ArrayTabControl.SelectedTab = GetCalibrationCuboidsControl().ArrayTabControl.Tabs(DimensionIndexToTabIndex(Dimension_Index))
                                 Exit For
                             End If
                         Next
@@ -600,11 +600,11 @@ Public Class FormulasControl
                         ' already changed and nothing else happens.
                         If frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes") Is Nothing Then Exit Sub
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes")
-                        For i As Integer = 0 To g_SharedAxes.MyNavigator.BindingSource.Count - 1
-                            Dim row As DataRow = CType(g_SharedAxes.MyNavigator.BindingSource.List(i), DataRowView).Row
+                        For i As Integer = 0 To GetCalibrationSharedAxesControl().MyNavigator.BindingSource.Count - 1
+                            Dim row As DataRow = CType(GetCalibrationSharedAxesControl().MyNavigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("OffsetByte")) = offset_add Then
-                                g_SharedAxes.MyNavigator.BindingSource.Position = i
-                                g_SharedAxes.ArrayTabControl.SelectedTab = g_SharedAxes.ArrayTabControl.Tabs(DimensionIndexToTabIndex(Dimension_Index))
+                                GetCalibrationSharedAxesControl().MyNavigator.BindingSource.Position = i
+                                GetCalibrationSharedAxesControl().ArrayTabControl.SelectedTab = GetCalibrationSharedAxesControl().ArrayTabControl.Tabs(DimensionIndexToTabIndex(Dimension_Index))
                                 Exit For
                             End If
                         Next

@@ -211,7 +211,7 @@ Public Class GroupsControl
             GroupRelatedObjectsList.Rows.Clear()
         End If
         ' Delete is enabled, on the first instance, only while Groups has rows not marked deleted.
-        If GetFirstInstance() IsNot Nothing Then GetFirstInstance().Groups_Navigator_Elimina.Enabled = (DeviceDataSet.Tables("Groups").Select.Length > 0)
+        If GetGroupsControl() IsNot Nothing Then GetGroupsControl().Groups_Navigator_Elimina.Enabled = (DeviceDataSet.Tables("Groups").Select.Length > 0)
 
         GroupRelatedObjectsList.Columns("FactoryName").AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
         GroupRelatedObjectsList.Columns("TableTranslatedName").Width = 70
@@ -702,7 +702,7 @@ Public Class GroupsControl
             c.AutoSizeMode = DataGridViewAutoSizeColumnMode.AllCells
         Next
         ' The refresh goes to the first instance's grid, which need not be this one.
-        GetFirstInstance().GROUP_DATAGRID.Refresh()
+        GetGroupsControl().GROUP_DATAGRID.Refresh()
         Aggiorna_ListaOggettiCollegatiAQuestoGruppo()
         Aggiorna_ListaOggettiCollegatiANessunGruppo()
         Aggiorna_Note()
@@ -724,20 +724,20 @@ Public Class GroupsControl
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageChannels")
                         ' The first row whose TabAdr equals the offset becomes current. With no
                         ' match, the tab is still switched and the position is kept.
-                        For riga As Integer = 0 To GetFirstChannelsInstance.ChannelsNavigator.BindingSource.Count - 1
-                            Dim ricordo As DataRow = CType(GetFirstChannelsInstance.ChannelsNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
+                        For riga As Integer = 0 To GetChannelsControl().ChannelsNavigator.BindingSource.Count - 1
+                            Dim ricordo As DataRow = CType(GetChannelsControl().ChannelsNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
                             If CInt(ricordo("TabAdr")) = offset Then
-                                GetFirstChannelsInstance.ChannelsNavigator.BindingSource.Position = riga
+                                GetChannelsControl().ChannelsNavigator.BindingSource.Position = riga
                                 Exit For
                             End If
                         Next
                     Case "CalibrationValues"
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationValues")
-                        For riga As Integer = 0 To GetFirstValuesInstance.Values_Navigator.BindingSource.Count - 1
-                            Dim ricordo As DataRow = CType(GetFirstValuesInstance.Values_Navigator.BindingSource.List(riga), System.Data.DataRowView).Row
+                        For riga As Integer = 0 To GetCalibrationValuesControl().Values_Navigator.BindingSource.Count - 1
+                            Dim ricordo As DataRow = CType(GetCalibrationValuesControl().Values_Navigator.BindingSource.List(riga), System.Data.DataRowView).Row
                             If CInt(ricordo("OffsetByte")) = offset Then
-                                GetFirstValuesInstance.Values_Navigator.BindingSource.Position = riga
+                                GetCalibrationValuesControl().Values_Navigator.BindingSource.Position = riga
                                 Exit For
                             End If
                         Next
@@ -745,30 +745,30 @@ Public Class GroupsControl
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCurves")
 
-                        For riga As Integer = 0 To GetFirstCurvesInstance.MyNavigator.BindingSource.Count - 1
-                            Dim ricordo As DataRow = CType(GetFirstCurvesInstance.MyNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
+                        For riga As Integer = 0 To GetCalibrationCurvesControl().MyNavigator.BindingSource.Count - 1
+                            Dim ricordo As DataRow = CType(GetCalibrationCurvesControl().MyNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
                             If CInt(ricordo("OffsetByte")) = offset Then
-                                GetFirstCurvesInstance.MyNavigator.BindingSource.Position = riga
+                                GetCalibrationCurvesControl().MyNavigator.BindingSource.Position = riga
                                 Exit For
                             End If
                         Next
                     Case "CalibrationMaps"
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationMaps")
-                        For riga As Integer = 0 To GetFirstMapsInstance.MyNavigator.BindingSource.Count - 1
-                            Dim ricordo As DataRow = CType(GetFirstMapsInstance.MyNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
+                        For riga As Integer = 0 To GetCalibrationMapsControl().MyNavigator.BindingSource.Count - 1
+                            Dim ricordo As DataRow = CType(GetCalibrationMapsControl().MyNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
                             If CInt(ricordo("OffsetByte")) = offset Then
-                                GetFirstMapsInstance.MyNavigator.BindingSource.Position = riga
+                                GetCalibrationMapsControl().MyNavigator.BindingSource.Position = riga
                                 Exit For
                             End If
                         Next
                     Case "CalibrationCuboids"
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCuboids")
-                        For riga As Integer = 0 To GetFirstCuboidsInstance.MyNavigator.BindingSource.Count - 1
-                            Dim ricordo As DataRow = CType(GetFirstCuboidsInstance.MyNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
+                        For riga As Integer = 0 To GetCalibrationCuboidsControl().MyNavigator.BindingSource.Count - 1
+                            Dim ricordo As DataRow = CType(GetCalibrationCuboidsControl().MyNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
                             If CInt(ricordo("OffsetByte")) = offset Then
-                                GetFirstCuboidsInstance.MyNavigator.BindingSource.Position = riga
+                                GetCalibrationCuboidsControl().MyNavigator.BindingSource.Position = riga
                                 Exit For
                             End If
                         Next
@@ -779,10 +779,10 @@ Public Class GroupsControl
                         ' tab is selected.
                         If frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes") IsNot Nothing Then
                             frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes")
-                            For riga As Integer = 0 To GetFirstSharedAxesInstance.MyNavigator.BindingSource.Count - 1
-                                Dim ricordo As DataRow = CType(GetFirstSharedAxesInstance.MyNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
+                            For riga As Integer = 0 To GetCalibrationSharedAxesControl().MyNavigator.BindingSource.Count - 1
+                                Dim ricordo As DataRow = CType(GetCalibrationSharedAxesControl().MyNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
                                 If CInt(ricordo("OffsetByte")) = offset Then
-                                    GetFirstSharedAxesInstance.MyNavigator.BindingSource.Position = riga
+                                    GetCalibrationSharedAxesControl().MyNavigator.BindingSource.Position = riga
                                     Exit For
                                 End If
                             Next
@@ -1146,7 +1146,7 @@ Tabella_ricerca_ricordo4:
         Dim risposta As MsgBoxResult = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, DictionaryMessageEditor.MSG1, Msgboxstring)
         If risposta = MsgBoxResult.No Then Exit Sub
         ' The first instance is disabled during the rewrite and re-enabled at the end.
-        GetFirstInstance.Enabled = False
+        GetGroupsControl().Enabled = False
         ' The sorted copy is written back into the original, so the table's physical row order
         ' changes, not only the view.
         Dim nuovatabella As DataTable = DeviceDataSet.Tables("Groups").Copy
@@ -1168,12 +1168,12 @@ Tabella_ricerca_ricordo4:
         For Each c In GROUP_DATAGRID.Columns
             c.AutoSizeMode = DataGridViewAutoSizeColumnMode.AllCells
         Next
-        GetFirstInstance.GROUP_DATAGRID.Refresh()
+        GetGroupsControl().GROUP_DATAGRID.Refresh()
         Aggiorna_ListaOggettiCollegatiAQuestoGruppo()
         Aggiorna_ListaOggettiCollegatiANessunGruppo()
         Aggiorna_Note()
         Call CaricaImpostazioniDataGrid()
-        GetFirstInstance.Enabled = True
+        GetGroupsControl().Enabled = True
     End Sub
 
     Private Sub GroupFreeObjectsList_MouseDown(sender As Object, e As MouseEventArgs) Handles GroupFreeObjectsList.MouseDown

@@ -474,33 +474,33 @@ Public Class IncrementsControl
                     frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCurves")
                     ' Selects the first row whose OffsetByte equals the grid's Offset, then the
                     ' tab for the dimension.
-                    For k = 0 To GetTabCurve().MyNavigator.BindingSource.Count - 1
-                        Dim drv As DataRow = CType(GetTabCurve().MyNavigator.BindingSource.List(k), System.Data.DataRowView).Row
+                    For k = 0 To GetCalibrationCurvesControl().MyNavigator.BindingSource.Count - 1
+                        Dim drv As DataRow = CType(GetCalibrationCurvesControl().MyNavigator.BindingSource.List(k), System.Data.DataRowView).Row
                         If CType(drv("OffsetByte"), Integer) = OffsetAddress Then
-                            GetTabCurve().MyNavigator.BindingSource.Position = k
-                            GetTabCurve().ArrayTabControl.SelectedTab = GetTabCurve().ArrayTabControl.Tabs(TabDimension(Tipo_dimensione))
+                            GetCalibrationCurvesControl().MyNavigator.BindingSource.Position = k
+                            GetCalibrationCurvesControl().ArrayTabControl.SelectedTab = GetCalibrationCurvesControl().ArrayTabControl.Tabs(DimensionIndexToTabIndex(Tipo_dimensione))
                             Exit For
                         End If
                     Next
                 Case "CalibrationMaps"
                     frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                     frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationMaps")
-                    For k = 0 To GetTabMap().MyNavigator.BindingSource.Count - 1
-                        Dim drv As DataRow = CType(GetTabMap().MyNavigator.BindingSource.List(k), System.Data.DataRowView).Row
+                    For k = 0 To GetCalibrationMapsControl().MyNavigator.BindingSource.Count - 1
+                        Dim drv As DataRow = CType(GetCalibrationMapsControl().MyNavigator.BindingSource.List(k), System.Data.DataRowView).Row
                         If CType(drv("OffsetByte"), Integer) = OffsetAddress Then
-                            GetTabMap().MyNavigator.BindingSource.Position = k
-                            GetTabMap().ArrayTabControl.SelectedTab = GetTabMap().ArrayTabControl.Tabs(TabDimension(Tipo_dimensione))
+                            GetCalibrationMapsControl().MyNavigator.BindingSource.Position = k
+                            GetCalibrationMapsControl().ArrayTabControl.SelectedTab = GetCalibrationMapsControl().ArrayTabControl.Tabs(DimensionIndexToTabIndex(Tipo_dimensione))
                             Exit For
                         End If
                     Next
                 Case "CalibrationCuboids"
                     frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                     frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCuboids")
-                    For k = 0 To GetTabCuboids().MyNavigator.BindingSource.Count - 1
-                        Dim drv As DataRow = CType(GetTabCuboids().MyNavigator.BindingSource.List(k), System.Data.DataRowView).Row
+                    For k = 0 To GetCalibrationCuboidsControl().MyNavigator.BindingSource.Count - 1
+                        Dim drv As DataRow = CType(GetCalibrationCuboidsControl().MyNavigator.BindingSource.List(k), System.Data.DataRowView).Row
                         If CType(drv("OffsetByte"), Integer) = OffsetAddress Then
-                            GetTabCuboids().MyNavigator.BindingSource.Position = k
-                            GetTabCuboids().ArrayTabControl.SelectedTab = GetTabCuboids().ArrayTabControl.Tabs(TabDimension(Tipo_dimensione))
+                            GetCalibrationCuboidsControl().MyNavigator.BindingSource.Position = k
+                            GetCalibrationCuboidsControl().ArrayTabControl.SelectedTab = GetCalibrationCuboidsControl().ArrayTabControl.Tabs(DimensionIndexToTabIndex(Tipo_dimensione))
                             Exit For
                         End If
                     Next

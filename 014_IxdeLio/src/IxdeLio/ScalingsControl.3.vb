@@ -57,35 +57,35 @@ Partial Public Class ScalingsControl
                     Case "CalibrationCurves"
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCurves")
-                        For I As Integer = 0 To CommonModule.GetCalibrationCurvesControl().MyNavigator.BindingSource.Count - 1
-                            Dim RowLetta As DataRow = DirectCast(CommonModule.GetCalibrationCurvesControl().MyNavigator.BindingSource.List(I), DataRowView).Row
+                        For I As Integer = 0 To GetCalibrationCurvesControl().MyNavigator.BindingSource.Count - 1
+                            Dim RowLetta As DataRow = DirectCast(GetCalibrationCurvesControl().MyNavigator.BindingSource.List(I), DataRowView).Row
                             If CInt(RowLetta("OffsetByte")) = OffsetOggetto Then
-                                CommonModule.GetCalibrationCurvesControl().MyNavigator.BindingSource.Position = I
+                                GetCalibrationCurvesControl().MyNavigator.BindingSource.Position = I
                                 ' The array tab is chosen from the dimension index of the related
                                 ' row, and only once the matching object has been found.
-                                CommonModule.GetCalibrationCurvesControl().ArrayTabControl.SelectedTab = CommonModule.GetCalibrationCurvesControl().ArrayTabControl.Tabs(FunLavoro.IndiceTabArray(IndiceDimensione))
+                                GetCalibrationCurvesControl().ArrayTabControl.SelectedTab = GetCalibrationCurvesControl().ArrayTabControl.Tabs(DimensionIndexToTabIndex(IndiceDimensione))
                                 Exit For
                             End If
                         Next
                     Case "CalibrationMaps"
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationMaps")
-                        For I As Integer = 0 To CommonModule.GetCalibrationMapsControl().MyNavigator.BindingSource.Count - 1
-                            Dim RowLetta As DataRow = DirectCast(CommonModule.GetCalibrationMapsControl().MyNavigator.BindingSource.List(I), DataRowView).Row
+                        For I As Integer = 0 To GetCalibrationMapsControl().MyNavigator.BindingSource.Count - 1
+                            Dim RowLetta As DataRow = DirectCast(GetCalibrationMapsControl().MyNavigator.BindingSource.List(I), DataRowView).Row
                             If CInt(RowLetta("OffsetByte")) = OffsetOggetto Then
-                                CommonModule.GetCalibrationMapsControl().MyNavigator.BindingSource.Position = I
-                                CommonModule.GetCalibrationMapsControl().ArrayTabControl.SelectedTab = CommonModule.GetCalibrationMapsControl().ArrayTabControl.Tabs(FunLavoro.IndiceTabArray(IndiceDimensione))
+                                GetCalibrationMapsControl().MyNavigator.BindingSource.Position = I
+                                GetCalibrationMapsControl().ArrayTabControl.SelectedTab = GetCalibrationMapsControl().ArrayTabControl.Tabs(DimensionIndexToTabIndex(IndiceDimensione))
                                 Exit For
                             End If
                         Next
                     Case "CalibrationCuboids"
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCuboids")
-                        For I As Integer = 0 To CommonModule.GetCalibrationCuboidsControl().MyNavigator.BindingSource.Count - 1
-                            Dim RowLetta As DataRow = DirectCast(CommonModule.GetCalibrationCuboidsControl().MyNavigator.BindingSource.List(I), DataRowView).Row
+                        For I As Integer = 0 To GetCalibrationCuboidsControl().MyNavigator.BindingSource.Count - 1
+                            Dim RowLetta As DataRow = DirectCast(GetCalibrationCuboidsControl().MyNavigator.BindingSource.List(I), DataRowView).Row
                             If CInt(RowLetta("OffsetByte")) = OffsetOggetto Then
-                                CommonModule.GetCalibrationCuboidsControl().MyNavigator.BindingSource.Position = I
-                                CommonModule.GetCalibrationCuboidsControl().ArrayTabControl.SelectedTab = CommonModule.GetCalibrationCuboidsControl().ArrayTabControl.Tabs(FunLavoro.IndiceTabArray(IndiceDimensione))
+                                GetCalibrationCuboidsControl().MyNavigator.BindingSource.Position = I
+                                GetCalibrationCuboidsControl().ArrayTabControl.SelectedTab = GetCalibrationCuboidsControl().ArrayTabControl.Tabs(DimensionIndexToTabIndex(IndiceDimensione))
                                 Exit For
                             End If
                         Next
@@ -95,11 +95,11 @@ Partial Public Class ScalingsControl
                         ' when it is absent.
                         If frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes") IsNot Nothing Then
                             frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes")
-                            For I As Integer = 0 To CommonModule.GetCalibrationSharedAxesControl().MyNavigator.BindingSource.Count - 1
-                                Dim RowLetta As DataRow = DirectCast(CommonModule.GetCalibrationSharedAxesControl().MyNavigator.BindingSource.List(I), DataRowView).Row
+                            For I As Integer = 0 To GetCalibrationSharedAxesControl().MyNavigator.BindingSource.Count - 1
+                                Dim RowLetta As DataRow = DirectCast(GetCalibrationSharedAxesControl().MyNavigator.BindingSource.List(I), DataRowView).Row
                                 If CInt(RowLetta("OffsetByte")) = OffsetOggetto Then
-                                    CommonModule.GetCalibrationSharedAxesControl().MyNavigator.BindingSource.Position = I
-                                    CommonModule.GetCalibrationSharedAxesControl().ArrayTabControl.SelectedTab = CommonModule.GetCalibrationSharedAxesControl().ArrayTabControl.Tabs(FunLavoro.IndiceTabArray(IndiceDimensione))
+                                    GetCalibrationSharedAxesControl().MyNavigator.BindingSource.Position = I
+                                    GetCalibrationSharedAxesControl().ArrayTabControl.SelectedTab = GetCalibrationSharedAxesControl().ArrayTabControl.Tabs(DimensionIndexToTabIndex(IndiceDimensione))
                                     Exit For
                                 End If
                             Next

@@ -93,7 +93,7 @@ Public Class TypesControl
 
         ' The control stays disabled while the ID is written to all tables.
         Me.Enabled = False
-        Dim datarow As DataRow = CType(TypesControlCorrente.TypesNavigator.BindingSource.List(TypesControlCorrente.TypesNavigator.BindingSource.Position), DataRowView).Row
+        Dim datarow As DataRow = CType(GetTypesControl().TypesNavigator.BindingSource.List(GetTypesControl().TypesNavigator.BindingSource.Position), DataRowView).Row
         datarow("ID") = CalibrationTypeNewId
 
         'Aggiorna tutte altre tabelle
@@ -141,7 +141,7 @@ Public Class TypesControl
                     ' The navigator text is 1-based and Position is 0-based, so "3" selects
                     ' position 2. Non-numeric text makes CInt throw, which is caught, and the
                     ' position is left unchanged.
-                    TypesControlCorrente.TypesNavigator.BindingSource.Position = CInt(Types_Navigator_Text.Text) - 1
+                    GetTypesControl().TypesNavigator.BindingSource.Position = CInt(Types_Navigator_Text.Text) - 1
                     AggiornaHeader()
                 End If
             Catch
@@ -241,9 +241,9 @@ Public Class TypesControl
             If Not Me.Enabled Then
                 Exit Sub
             End If
-            TypesControlCorrente.LabelMaxSize.Visible = VisibilitaVersioneAvanzata
-            TypesControlCorrente.TYPE_MAXSIZE.Visible = VisibilitaVersioneAvanzata
-            TypesControlCorrente.FactoryNameButton_Separator.Visible = TypesControlCorrente.FactoryNameButton.Visible
+            GetTypesControl().LabelMaxSize.Visible = VisibilitaVersioneAvanzata
+            GetTypesControl().TYPE_MAXSIZE.Visible = VisibilitaVersioneAvanzata
+            GetTypesControl().FactoryNameButton_Separator.Visible = GetTypesControl().FactoryNameButton.Visible
             ' The variable name gets a white background and a tooltip only when both the
             ' professional and the advanced versions are enabled.
             If VisibilitaVersioneProfessionale And VisibilitaVersioneAvanzata Then
@@ -255,14 +255,14 @@ Public Class TypesControl
             End If
             AggiornaTooltip()
             'carica prima riga dati
-            If TypesControlCorrente.TypesNavigator.BindingSource IsNot Nothing Then
-                If TypesControlCorrente.TypesNavigator.BindingSource.List.Count > 0 Then
-                    If TypesControlCorrente.TypesNavigator.BindingSource.Position >= 0 Then
+            If GetTypesControl().TypesNavigator.BindingSource IsNot Nothing Then
+                If GetTypesControl().TypesNavigator.BindingSource.List.Count > 0 Then
+                    If GetTypesControl().TypesNavigator.BindingSource.Position >= 0 Then
                         ' BlockReading is cleared before the current record is shown.
                         If BlockReading Then SetBlockReading(False)
                         ' This shows the record at the current position, which is not necessarily
                         ' the first row.
-                        Dim datarow As DataRow = CType(TypesControlCorrente.TypesNavigator.BindingSource.List(TypesControlCorrente.TypesNavigator.BindingSource.Position), DataRowView).Row
+                        Dim datarow As DataRow = CType(GetTypesControl().TypesNavigator.BindingSource.List(GetTypesControl().TypesNavigator.BindingSource.Position), DataRowView).Row
                         Aggiorna_visualizzazione_singolo_record(datarow)
                         ValidateNumericRangeControls()
                         ValidateCustomControls()
@@ -282,7 +282,7 @@ Public Class TypesControl
         Dim nomefile As String = ""
         Dim category As Integer = 1
         If DeviceDataSet.Tables("CalibrationTypes").Columns.Contains("Category") Then
-            Dim datarow As DataRow = CType(TypesControlCorrente.TypesNavigator.BindingSource.List(TypesControlCorrente.TypesNavigator.BindingSource.Position), DataRowView).Row
+            Dim datarow As DataRow = CType(GetTypesControl().TypesNavigator.BindingSource.List(GetTypesControl().TypesNavigator.BindingSource.Position), DataRowView).Row
             category = CInt(datarow.Item("Category"))
         Else
             category = 1
@@ -356,7 +356,7 @@ Public Class TypesControl
 
         Dim lunghezza As Integer = CType(Val(StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFIDStringSize")), Integer)
 
-        Dim datarow As DataRow = CType(TypesControlCorrente.TypesNavigator.BindingSource.List(TypesControlCorrente.TypesNavigator.BindingSource.Position), DataRowView).Row
+        Dim datarow As DataRow = CType(GetTypesControl().TypesNavigator.BindingSource.List(GetTypesControl().TypesNavigator.BindingSource.Position), DataRowView).Row
         Dim vname As String = CType(datarow.Item("FactoryName"), String)
 
         ' The ELF is loaded here on demand, and the variable names are refreshed only when that
@@ -870,7 +870,7 @@ Public Class TypesControl
                 Dim mess As String = calibrationsize.ToString
                 ' Keeps the field's format. If the text already starts with "0x", the computed
                 ' size is written in hex after "0x".
-                If TypesControlCorrente.TYPE_MAXSIZE.Text.StartsWith("0x") Then mess = "0x" & HEX_From_Dec(CULng(calibrationsize))
+                If GetTypesControl().TYPE_MAXSIZE.Text.StartsWith("0x") Then mess = "0x" & HEX_From_Dec(CULng(calibrationsize))
                 ' Setting Text also raises TextChanged. The explicit apply then commits and
                 ' refreshes everything.
                 TYPE_MAXSIZE.Text = mess
@@ -888,7 +888,7 @@ Public Class TypesControl
     ''' check, and duplicates are not removed.
     ''' </summary>
     Private Sub UnreferencedVariablesList_Click(sender As Object, e As EventArgs) Handles UnreferencedVariablesList.Click
-        Dim datarow As DataRow = CType(TypesControlCorrente.TypesNavigator.BindingSource.Current, DataRowView).Row
+        Dim datarow As DataRow = CType(GetTypesControl().TypesNavigator.BindingSource.Current, DataRowView).Row
         Dim Offset As String = CType(datarow("Address"), String)
         Dim val1 As Long
         Dim val2 As Long
