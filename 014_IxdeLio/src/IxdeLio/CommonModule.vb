@@ -1,14 +1,8 @@
 Namespace IxdeLio
 ''' <summary>
-''' The editor's common state that the panels read: the window that owns their dialogs, the screen
-''' scale of the window's sizes, whether the calibration limits are handled and the calibration type
-''' being edited.
+''' The editor's common state that the panels read: the window that owns their dialogs.
 ''' </summary>
 Partial Module CommonModule
-
-    Public ScaleFactor As Double = 1
-    Public GestioneLimiti As Boolean
-    Public CurrentCalibrationTypeID As String = ""
 
     Public ReadOnly Property OwnerWindow As IWin32Window
         Get

@@ -47,7 +47,7 @@ Partial Module CommonModule1
         box.ForeColor = SystemColors.WindowText
         If Convert.ToString(row(box.Name)) = box.Text Then Exit Sub
         row(box.Name) = box.Text
-        fCLw40Oveky4EmgcmsmN.frmDeviceEditor.SetEdited()
+        SetChangedflag(True)
     End Sub
 
     Public Sub TextBoxKeyDownHandler(ByVal box As TextBox, ByVal e As KeyEventArgs, ByVal recordIndex As Integer, ByVal tableName As String)

@@ -46,7 +46,7 @@ Partial Friend Class frmDeviceEditor
 
         EnableAutomaticValidation = True
 
-        DeviceModified = False
+        SetChangedflag(False)
 
         LogEvent("inizio load", False)
 
