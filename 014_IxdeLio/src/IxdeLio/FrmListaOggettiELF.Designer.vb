@@ -354,7 +354,7 @@ Partial Class FrmListaOggettiELF
         Me.ClientSize = New System.Drawing.Size(684, 462)
         Me.Controls.Add(Me.TableLayoutPanel1)
         Me.Cursor = System.Windows.Forms.Cursors.Default
-        Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        If GetType(FrmListaOggettiELF).Assembly.GetManifestResourceInfo(resources.BaseName & ".resources") IsNot Nothing Then Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.KeyPreview = True
         Me.Location = New System.Drawing.Point(1, 1)
         Me.MinimizeBox = False

@@ -58,6 +58,11 @@ Public Class FrmListaOggettiELF
     ''' </summary>
     Public My_ElementToFindField As String
     Public My_ElementToFind As String
+    ''' <summary>The addresses of the variables listed, both ends included.</summary>
+    Public MinVarAddress As ULong = 0
+    Public MaxVarAddress As ULong = ULong.MaxValue
+    ''' <summary>The device table the chosen variables go into (its FactoryName column); Nothing: none.</summary>
+    Public ELFSC2File As DataTable
 
     ''' <summary>
     ''' Rebuilt by each rappresentazione call and dropped before every reload.
@@ -163,17 +168,17 @@ Public Class FrmListaOggettiELF
 
         My_Dataset.Tables(0).Rows.Clear()
         If Not My_CompleteArrays Then
-            For I = 0 To ListaVariabiliElfOriginaleCompatta.Length - 1
-                If (ListaVariabiliElfOriginaleCompatta(I).oggettobase.DaDll.Address >= MinVarAddress And ListaVariabiliElfOriginaleCompatta(I).oggettobase.DaDll.Address <= MaxVarAddress) Then
+            For I = 0 To ElfClassObject.ListaVariabiliElfOriginaleCompatta.Length - 1
+                If (ElfClassObject.ListaVariabiliElfOriginaleCompatta(I).oggettobase.DaDll.Address >= MinVarAddress And ElfClassObject.ListaVariabiliElfOriginaleCompatta(I).oggettobase.DaDll.Address <= MaxVarAddress) Then
                     ' The compact list always passes True in the column where the full list passes
                     ' its FirstArray flag.
-                    My_Dataset.Tables(0).Rows.Add(False, 0, "", Int01ToBool(ListaVariabiliElfOriginaleCompatta(I).oggettobase.DaDll.flagStatic), ListaVariabiliElfOriginaleCompatta(I).oggettobase.DaDll.moduleName, ListaVariabiliElfOriginaleCompatta(I).oggettobase.DaDll.functionName, ListaVariabiliElfOriginaleCompatta(I).oggettobase.MyCleanName, "0x" & FixedSizeAddressHex(CULng(ListaVariabiliElfOriginaleCompatta(I).oggettobase.DaDll.Address), 4), ListaVariabiliElfOriginaleCompatta(I).oggettobase.DaDll.byteSize, ListaVariabiliElfOriginaleCompatta(I).oggettobase.DaDll.byteSize, ListaVariabiliElfOriginaleCompatta(I).oggettobase.DaDll.flagELFVarType, True, ListaVariabiliElfOriginaleCompatta(I).oggettobase.DaDll.Name, ListaVariabiliElfOriginaleCompatta(I).oggettobase.StructuredVarArray)
+                    My_Dataset.Tables(0).Rows.Add(False, 0, "", Int01ToBool(ElfClassObject.ListaVariabiliElfOriginaleCompatta(I).oggettobase.DaDll.flagStatic), ElfClassObject.ListaVariabiliElfOriginaleCompatta(I).oggettobase.DaDll.moduleName, ElfClassObject.ListaVariabiliElfOriginaleCompatta(I).oggettobase.DaDll.functionName, ElfClassObject.ListaVariabiliElfOriginaleCompatta(I).oggettobase.MyCleanName, "0x" & FixedSizeAddressHex(CULng(ElfClassObject.ListaVariabiliElfOriginaleCompatta(I).oggettobase.DaDll.Address), 4), ElfClassObject.ListaVariabiliElfOriginaleCompatta(I).oggettobase.DaDll.byteSize, ElfClassObject.ListaVariabiliElfOriginaleCompatta(I).oggettobase.DaDll.byteSize, ElfClassObject.ListaVariabiliElfOriginaleCompatta(I).oggettobase.DaDll.flagELFVarType, True, ElfClassObject.ListaVariabiliElfOriginaleCompatta(I).oggettobase.DaDll.Name, ElfClassObject.ListaVariabiliElfOriginaleCompatta(I).oggettobase.StructuredVarArray)
                 End If
             Next
         Else
-            For I = 0 To ListaVariabiliElfOriginale.Length - 1
-                If (ListaVariabiliElfOriginale(I).DaDll.Address >= MinVarAddress And ListaVariabiliElfOriginale(I).DaDll.Address <= MaxVarAddress) Then
-                    My_Dataset.Tables(0).Rows.Add(False, 0, "", Int01ToBool(ListaVariabiliElfOriginale(I).DaDll.flagStatic), ListaVariabiliElfOriginale(I).DaDll.moduleName, ListaVariabiliElfOriginale(I).DaDll.functionName, ListaVariabiliElfOriginale(I).MyCleanName, "0x" & FixedSizeAddressHex(CULng(ListaVariabiliElfOriginale(I).DaDll.Address), 4), ListaVariabiliElfOriginale(I).DaDll.byteSize, ListaVariabiliElfOriginale(I).DaDll.byteSize, ListaVariabiliElfOriginale(I).DaDll.flagELFVarType, ListaVariabiliElfOriginaleFirstArray(I), ListaVariabiliElfOriginale(I).DaDll.Name, ListaVariabiliElfOriginale(I).StructuredVarArray)
+            For I = 0 To ElfClassObject.ListaVariabiliElfOriginale.Length - 1
+                If (ElfClassObject.ListaVariabiliElfOriginale(I).DaDll.Address >= MinVarAddress And ElfClassObject.ListaVariabiliElfOriginale(I).DaDll.Address <= MaxVarAddress) Then
+                    My_Dataset.Tables(0).Rows.Add(False, 0, "", Int01ToBool(ElfClassObject.ListaVariabiliElfOriginale(I).DaDll.flagStatic), ElfClassObject.ListaVariabiliElfOriginale(I).DaDll.moduleName, ElfClassObject.ListaVariabiliElfOriginale(I).DaDll.functionName, ElfClassObject.ListaVariabiliElfOriginale(I).MyCleanName, "0x" & FixedSizeAddressHex(CULng(ElfClassObject.ListaVariabiliElfOriginale(I).DaDll.Address), 4), ElfClassObject.ListaVariabiliElfOriginale(I).DaDll.byteSize, ElfClassObject.ListaVariabiliElfOriginale(I).DaDll.byteSize, ElfClassObject.ListaVariabiliElfOriginale(I).DaDll.flagELFVarType, ElfClassObject.ListaVariabiliElfOriginaleFirstArray(I), ElfClassObject.ListaVariabiliElfOriginale(I).DaDll.Name, ElfClassObject.ListaVariabiliElfOriginale(I).StructuredVarArray)
                 End If
             Next
         End If
@@ -182,8 +187,8 @@ Public Class FrmListaOggettiELF
 
         TC = My.Computer.Clock.TickCount
         firstTC = TC
-        CountVarOriginaleCompatta = ListaVariabiliElfOriginaleCompatta.Length
-        CountVarOriginale = ListaVariabiliElfOriginale.Length
+        CountVarOriginaleCompatta = ElfClassObject.ListaVariabiliElfOriginaleCompatta.Length
+        CountVarOriginale = ElfClassObject.ListaVariabiliElfOriginale.Length
         rappresentazione()
         ' Clears any earlier selection so a stale one is never returned.
         Me.My_Record = Nothing

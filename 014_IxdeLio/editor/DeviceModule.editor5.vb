@@ -1,0 +1,34 @@
+Namespace IxdeLio
+' The ELF the editor has loaded (the window's ElfClassObject; the panels and ELF tools read its lists as
+' ElfCaricato's and as their own), and the helpers of the ELF variable lists.
+Partial Module DeviceModule
+
+    Public ElfClassObject As ElfClass
+
+    ''' <summary>Set when the editor closes: the open ELF lists close with it.</summary>
+    Public ClosingApplication As Boolean
+
+    Public Const SearchToolTipText As String = "* = any characters, ? = one character"
+
+    ''' <summary>The search text as a Like pattern: * and ? stay wildcards, [ and # are matched as they are.</summary>
+    Public Function LikeStringWildcardsPlain(ByVal testo As String) As String
+        Return testo.Replace("[", "[[]").Replace("#", "[#]")
+    End Function
+
+    ''' <summary>Adds each value of the column of the table (when there is one) as a key, once.</summary>
+    Public Sub CreateUnorderedKeyCollection(ByVal chiavi As Dictionary(Of String, String), ByVal tabella As DataTable, ByVal colonna As String, ByVal svuota As Boolean)
+        If svuota Then chiavi.Clear()
+        If tabella Is Nothing OrElse Not tabella.Columns.Contains(colonna) Then Exit Sub
+        For Each riga As DataRow In tabella.Rows
+            If riga.RowState <> DataRowState.Deleted AndAlso Not chiavi.ContainsKey(CStr(riga(colonna))) Then chiavi.Add(CStr(riga(colonna)), CStr(riga(colonna)))
+        Next
+    End Sub
+
+    ''' <summary>A dialog of the editor: centred on the window that opens it, out of the task bar.</summary>
+    Public Sub SetModaleFromParent(ByVal finestra As Form)
+        finestra.ShowInTaskbar = False
+        finestra.StartPosition = FormStartPosition.CenterParent
+    End Sub
+
+End Module
+End Namespace
