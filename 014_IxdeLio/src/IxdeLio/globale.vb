@@ -1,12 +1,10 @@
 Namespace IxdeLio
 ''' <summary>
-''' The ELF in the editor (ElfClassObject, loaded by the window's ELF validation; ElfCaricato once it
-''' is read) and the ELF variable that FrmELFSymbolsCheck shows: its address, size in bytes, sign
+''' Whether the editor's ELF (DeviceModule.ElfClassObject) is read, and the ELF variable that FrmELFSymbolsCheck shows: its address, size in bytes, sign
 ''' code (ELFVarType: 1 unsigned, 2 signed) and whether it is an array taken at its full size.
 ''' </summary>
 Partial Module globale
 
-    Public ElfClassObject As ElfClass
     Public ElfCaricato As Boolean
 
     Public ELFVarAddress As String = ""
