@@ -52,13 +52,14 @@ Module EditorStart
             End If
             extern_shared_IndiceDevice = editIndex
             DeviceDataSet = device.DeviceDataSet
+            DeviceFileName = device.DeviceFileName
             ' EDITOR_WINDOW is defined once the window's files are in IxdeLio2.vbproj (see README).
 #If EDITOR_WINDOW Then
             Application.EnableVisualStyles()
             Application.Run(fCLw40Oveky4EmgcmsmN.frmDeviceEditor)
 #End If
         End Using
-        Return IxdeLioSharedEnumsModule.IxdeLioExitCode.Ok
+        Return EditorExitCode
     End Function
 
 End Module

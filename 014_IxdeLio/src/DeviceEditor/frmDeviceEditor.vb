@@ -198,12 +198,12 @@ Partial Friend Class frmDeviceEditor
             Dim row As DataRow
             row = frm.My_List.NewRow
             row.Item("LanguageIndex") = 0
-            row.Item("Language") = LanguageNames(0)
+            row.Item("Language") = SharedVars.LanguageNames(0)
             frm.My_List.Rows.Add(row)
 
             row = frm.My_List.NewRow
             row.Item("LanguageIndex") = 1
-            row.Item("Language") = LanguageNames(1)
+            row.Item("Language") = SharedVars.LanguageNames(1)
             frm.My_List.Rows.Add(row)
 
             frm.My_ColumnNameToSort = ""
@@ -246,12 +246,12 @@ Partial Friend Class frmDeviceEditor
                     mb_res = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, _
                                           MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 190, _
                                           {Number_of_changed_records.ToString, _
-                                           LanguageNames(lang1), _
-                                           LanguageNames(lang2), _
+                                           SharedVars.LanguageNames(lang1), _
+                                           SharedVars.LanguageNames(lang2), _
                                            Number_of_columns.ToString, _
-                                           LanguageNames(lang2), _
-                                           LanguageNames(lang1), _
-                                           LanguageNames(lang2)})
+                                           SharedVars.LanguageNames(lang2), _
+                                           SharedVars.LanguageNames(lang1), _
+                                           SharedVars.LanguageNames(lang2)})
                 End If
                 If mb_res = MsgBoxResult.Yes Then
                     VisualizzaMemoryMapByteModificata_pezzo_di_memoria_translation_cambiata(lang, True, Number_of_changed_records, Number_of_columns)

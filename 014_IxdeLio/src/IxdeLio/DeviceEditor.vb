@@ -6,13 +6,13 @@ Partial Friend Class frmDeviceEditor
 
 	Private Sub ShowTooltipFormat(ByVal sender As Object, ByVal e As System.EventArgs)
 		Dim tb As TextBox = sender
-		Dim t As String = ToolTipFormat.GetToolTip(tb)
+		Dim t As String = ToolTip1.GetToolTip(tb)
 		' The tooltip stays up for 30000 ms, that is 30 seconds.
-		ToolTipFormat.Show(t, tb, 30000)
+		ToolTip1.Show(t, tb, 30000)
 	End Sub
 	Private Sub HideTooltipFormat(ByVal sender As Object, ByVal e As System.EventArgs)
 		Dim tb As TextBox = sender
-		ToolTipFormat.Hide(tb)
+		ToolTip1.Hide(tb)
 	End Sub
 	
 	Private Sub DeviceEditor_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs)

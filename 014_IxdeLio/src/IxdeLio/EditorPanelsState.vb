@@ -104,12 +104,6 @@ End Class
 End Namespace
 
 Namespace fCLw40Oveky4EmgcmsmN
-Partial Class DistribuzioneCanId
-    Private form_already_loaded As Boolean
-End Class
-End Namespace
-
-Namespace fCLw40Oveky4EmgcmsmN
 Partial Class frmDeviceEditor
     Private CTSP_Running As Boolean
     Private CheckStart As Boolean
@@ -120,6 +114,7 @@ Partial Class frmDeviceEditor
     Private ExpertModeActive As Boolean
     Private FeatureAddNewItem As Boolean
     Private FixedInternalNameModified As Boolean
+    Private form_already_loaded As Boolean
     Private IsElfOriented As Boolean
     Private LockEvents As Boolean
     Private UseElf As Boolean

@@ -38,7 +38,7 @@ Partial Public Class FrmELFSymbolsCheck
                 Next
                 ' Eventuale Commit La modifica è persistente solo in transazione ma la chiusura è senza commit
                 DbWorkingData.i1QITa0qpm6hgLV7AUhX.J3J0qafrb89.AcceptChanges()
-                CommonForms.u7m9xa00ThIPqItsxYvl.lbk0nNvQlj5(True)
+                SetChangedflag(True)
             End If
         End If
         ' 20110221
@@ -248,12 +248,12 @@ Partial Public Class FrmELFSymbolsCheck
 
     Public Sub CorreggiSizeArray()
         ' 20110825
-        If CommonForms.u7m9xa00ThIPqItsxYvl.dSD0GAvDkLE Then
-            If CommonForms.u7m9xa00ThIPqItsxYvl.CxM0Gp9e4yK Then
+        If globale.IsArray Then
+            If globale.UseMaxSize Then
                 ArrayPortionScrollbar.Value = ArrayPortionScrollbar.Maximum
                 ' Str puts a leading space before a positive number and Trim$ removes it. The
                 ' label shows EjX0GNVF5Ad times the scrollbar value, so 4 and 10 show "40".
-                SizeLab.Text = Trim$(Str(CommonForms.u7m9xa00ThIPqItsxYvl.EjX0GNVF5Ad * ArrayPortionScrollbar.Value))
+                SizeLab.Text = Trim$(Str(globale.ELFVarSize * ArrayPortionScrollbar.Value))
                 SistemaAspettoArrayPortionScrollBarESize()
             End If
         End If
@@ -294,7 +294,7 @@ Partial Public Class FrmELFSymbolsCheck
                 L6n01E0vtQK = Me.NewName.Text <> CType(Tipo("FactoryName"), String)
                 ' This is True for a trimmed name such as "tab[3]". CorreggiSizeArray reads this
                 ' flag.
-                CommonForms.u7m9xa00ThIPqItsxYvl.dSD0GAvDkLE = NewName.Text.Trim.EndsWith("]")
+                globale.IsArray = NewName.Text.Trim.EndsWith("]")
                 VerificavisibilityUseMaxSize()
                 VerificaVisibilityArrayPortionScrollBar()
                 VerificaAbilitazioneArrayPortionScrollBar()
@@ -312,18 +312,18 @@ Partial Public Class FrmELFSymbolsCheck
         ' the list on the selected tab holds exactly one row; otherwise nothing changes.
         If ListsTabControl.SelectedTab.Name = "Strutturata" Then
             If Me.Vvy01Ped2lH.ListaElfa.Rows.Count = 1 Then
-                CommonForms.u7m9xa00ThIPqItsxYvl.iYk0GVXBv6X = CByte(Vvy01Ped2lH.ListaElfa.Rows(0).Cells("ELFVarType").Value)
-                CommonForms.u7m9xa00ThIPqItsxYvl.wie0GSryhHg = CStr(Vvy01Ped2lH.ListaElfa.Rows(0).Cells("Address").Value)
+                globale.ELFVarSignChar = CByte(Vvy01Ped2lH.ListaElfa.Rows(0).Cells("ELFVarType").Value)
+                globale.ELFVarAddress = CStr(Vvy01Ped2lH.ListaElfa.Rows(0).Cells("Address").Value)
             Else
                 Exit Sub
             End If
         Else
             If Me.KXK01XJAARA.ListaElfa.Rows.Count = 1 Then
-                CommonForms.u7m9xa00ThIPqItsxYvl.iYk0GVXBv6X = CByte(KXK01XJAARA.ListaElfa.Rows(0).Cells("ELFVarType").Value)
-                CommonForms.u7m9xa00ThIPqItsxYvl.wie0GSryhHg = CStr(KXK01XJAARA.ListaElfa.Rows(0).Cells("Address").Value)
+                globale.ELFVarSignChar = CByte(KXK01XJAARA.ListaElfa.Rows(0).Cells("ELFVarType").Value)
+                globale.ELFVarAddress = CStr(KXK01XJAARA.ListaElfa.Rows(0).Cells("Address").Value)
                 ' Riporta l'array portion al valore minimo, da qui in avanti va resettato in NewNameTextChanged
-                CommonForms.u7m9xa00ThIPqItsxYvl.CxM0Gp9e4yK = False
-                SizeLab.Text = Trim$(Str(CommonForms.u7m9xa00ThIPqItsxYvl.EjX0GNVF5Ad))
+                globale.UseMaxSize = False
+                SizeLab.Text = Trim$(Str(globale.ELFVarSize))
             Else
                 Exit Sub
             End If

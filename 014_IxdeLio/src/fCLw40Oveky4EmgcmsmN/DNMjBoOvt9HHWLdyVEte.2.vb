@@ -33,48 +33,48 @@ Partial Friend Class frmDeviceEditor
             ' Without this guard a second attach would make each handler run twice per event, and
             ' a single detach would leave one copy attached.
             If (Me.H2qOtsEqJfQ = False) Then
-                AddHandler CanIDBaseToEcu_App.TextChanged, AddressOf Me.mpCOjWa25q7
-                AddHandler CanIDBaseToEcu_App.LostFocus, AddressOf Me.gDvOjFpci0m
-                AddHandler CanIDBaseToEcu_App.KeyDown, AddressOf Me.kJrOjdMY60D
+                AddHandler CanIDBaseToEcu_App.TextChanged, AddressOf Me.CanIDBaseToEcu_App_TextChanged
+                AddHandler CanIDBaseToEcu_App.LostFocus, AddressOf Me.CanIDBaseToEcu_App_LostFocus
+                AddHandler CanIDBaseToEcu_App.KeyDown, AddressOf Me.CanIDBaseToEcu_App_KeyDown
                 ' Only this box also reacts to the mouse entering and leaving; the other three
                 ' boxes take just TextChanged, LostFocus and KeyDown.
-                AddHandler CanIDBaseToEcu_App.MouseEnter, AddressOf Me.Yg4Oj0Trtxq
-                AddHandler CanIDBaseToEcu_App.MouseLeave, AddressOf Me.qpTOjrDPImZ
+                AddHandler CanIDBaseToEcu_App.MouseEnter, AddressOf Me.ShowTooltipFormat
+                AddHandler CanIDBaseToEcu_App.MouseLeave, AddressOf Me.HideTooltipFormat
 
-                AddHandler CanIDBaseToPC_App.TextChanged, AddressOf Me.YxIOwIRXUZ6
-                AddHandler CanIDBaseToPC_App.LostFocus, AddressOf Me.vMaOw01AtmA
-                AddHandler CanIDBaseToPC_App.KeyDown, AddressOf Me.HHjOwrcPNld
+                AddHandler CanIDBaseToPC_App.TextChanged, AddressOf Me.CanIDBaseToPC_App_TextChanged
+                AddHandler CanIDBaseToPC_App.LostFocus, AddressOf Me.CanIDBaseToPC_App_Leave
+                AddHandler CanIDBaseToPC_App.KeyDown, AddressOf Me.CanIDBaseToPC_App_KeyDown
 
-                AddHandler CanIDBaseToEcu_Kernel.TextChanged, AddressOf Me.MJ4Ojv51Xt2
-                AddHandler CanIDBaseToEcu_Kernel.LostFocus, AddressOf Me.x14OjjFIRW8
-                AddHandler CanIDBaseToEcu_Kernel.KeyDown, AddressOf Me.u2GOjwwVEHM
+                AddHandler CanIDBaseToEcu_Kernel.TextChanged, AddressOf Me.CanIDBaseToEcu_Kernel_TextChanged
+                AddHandler CanIDBaseToEcu_Kernel.LostFocus, AddressOf Me.CanIDBaseToEcu_Kernel_Leave
+                AddHandler CanIDBaseToEcu_Kernel.KeyDown, AddressOf Me.CanIDBaseToEcu_Kernel_KeyDown
 
-                AddHandler CanIDBaseToPC_Kernel.TextChanged, AddressOf Me.IfoOjHlir0G
-                AddHandler CanIDBaseToPC_Kernel.LostFocus, AddressOf Me.E2WOjtJqlYn
-                AddHandler CanIDBaseToPC_Kernel.KeyDown, AddressOf Me.GEbOjeU8flu
+                AddHandler CanIDBaseToPC_Kernel.TextChanged, AddressOf Me.CanIDBaseToPC_Kernel_TextChanged
+                AddHandler CanIDBaseToPC_Kernel.LostFocus, AddressOf Me.CanIDBaseToPC_Kernel_Leave
+                AddHandler CanIDBaseToPC_Kernel.KeyDown, AddressOf Me.CanIDBaseToPC_Kernel_KeyDown
                 Me.H2qOtsEqJfQ = True
             End If
         Else
             ' This list must mirror the attach list exactly; a handler missing here would stay
             ' attached after the flag is cleared.
             If (Me.H2qOtsEqJfQ = True) Then
-                RemoveHandler CanIDBaseToEcu_App.TextChanged, AddressOf Me.mpCOjWa25q7
-                RemoveHandler CanIDBaseToEcu_App.LostFocus, AddressOf Me.gDvOjFpci0m
-                RemoveHandler CanIDBaseToEcu_App.KeyDown, AddressOf Me.kJrOjdMY60D
-                RemoveHandler CanIDBaseToEcu_App.MouseEnter, AddressOf Me.Yg4Oj0Trtxq
-                RemoveHandler CanIDBaseToEcu_App.MouseLeave, AddressOf Me.qpTOjrDPImZ
+                RemoveHandler CanIDBaseToEcu_App.TextChanged, AddressOf Me.CanIDBaseToEcu_App_TextChanged
+                RemoveHandler CanIDBaseToEcu_App.LostFocus, AddressOf Me.CanIDBaseToEcu_App_LostFocus
+                RemoveHandler CanIDBaseToEcu_App.KeyDown, AddressOf Me.CanIDBaseToEcu_App_KeyDown
+                RemoveHandler CanIDBaseToEcu_App.MouseEnter, AddressOf Me.ShowTooltipFormat
+                RemoveHandler CanIDBaseToEcu_App.MouseLeave, AddressOf Me.HideTooltipFormat
 
-                RemoveHandler CanIDBaseToPC_App.TextChanged, AddressOf Me.YxIOwIRXUZ6
-                RemoveHandler CanIDBaseToPC_App.LostFocus, AddressOf Me.vMaOw01AtmA
-                RemoveHandler CanIDBaseToPC_App.KeyDown, AddressOf Me.HHjOwrcPNld
+                RemoveHandler CanIDBaseToPC_App.TextChanged, AddressOf Me.CanIDBaseToPC_App_TextChanged
+                RemoveHandler CanIDBaseToPC_App.LostFocus, AddressOf Me.CanIDBaseToPC_App_Leave
+                RemoveHandler CanIDBaseToPC_App.KeyDown, AddressOf Me.CanIDBaseToPC_App_KeyDown
 
-                RemoveHandler CanIDBaseToEcu_Kernel.TextChanged, AddressOf Me.MJ4Ojv51Xt2
-                RemoveHandler CanIDBaseToEcu_Kernel.LostFocus, AddressOf Me.x14OjjFIRW8
-                RemoveHandler CanIDBaseToEcu_Kernel.KeyDown, AddressOf Me.u2GOjwwVEHM
+                RemoveHandler CanIDBaseToEcu_Kernel.TextChanged, AddressOf Me.CanIDBaseToEcu_Kernel_TextChanged
+                RemoveHandler CanIDBaseToEcu_Kernel.LostFocus, AddressOf Me.CanIDBaseToEcu_Kernel_Leave
+                RemoveHandler CanIDBaseToEcu_Kernel.KeyDown, AddressOf Me.CanIDBaseToEcu_Kernel_KeyDown
 
-                RemoveHandler CanIDBaseToPC_Kernel.TextChanged, AddressOf Me.IfoOjHlir0G
-                RemoveHandler CanIDBaseToPC_Kernel.LostFocus, AddressOf Me.E2WOjtJqlYn
-                RemoveHandler CanIDBaseToPC_Kernel.KeyDown, AddressOf Me.GEbOjeU8flu
+                RemoveHandler CanIDBaseToPC_Kernel.TextChanged, AddressOf Me.CanIDBaseToPC_Kernel_TextChanged
+                RemoveHandler CanIDBaseToPC_Kernel.LostFocus, AddressOf Me.CanIDBaseToPC_Kernel_Leave
+                RemoveHandler CanIDBaseToPC_Kernel.KeyDown, AddressOf Me.CanIDBaseToPC_Kernel_KeyDown
 
                 ' Cleared only after all removals, matching the attach branch, which sets the flag
                 ' only after all additions.

@@ -28,7 +28,7 @@ Partial Friend Class frmDeviceEditor
         ' The dialog is modal, so the reload below runs only after it closes.
         IMoQ3vOM1mGIgtN9Q1Tm.A64OMpV4Dqu.FrmSpecialFunctions.ShowDialog(Sl80lZXPeXq)
 
-        u7m9xa00ThIPqItsxYvl.uOd00h3D3EK()
+        MakeSaveButtonsAvailable(False)
 
         If o3Gxkr0IjStCC3rjNF9N.S3A0OPf3FgU Then
 
@@ -74,22 +74,22 @@ Partial Friend Class frmDeviceEditor
         If i1QITa0qpm6hgLV7AUhX.K7H0qHNFxbJ Then
             ' NewKernel reflects the device's current kernel type. Only a change that differs from
             ' it does anything.
-            If ((KernelCombo.SelectedIndex = 0) And (o3Gxkr0IjStCC3rjNF9N.Kr90Oyc5l0T(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ).NewKernel)) Then
+            If ((KernelCombo.SelectedIndex = 0) And (DeviceSettingsList(DeviceKey).NewKernel)) Then
                 If (DeviceDataSet.Tables.Contains("PrgProgrammerHeader")) Then
                     If (Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 7, Nothing) = MsgBoxResult.Yes) Then
                         DeviceDataSet.Tables.Remove("PrgProgrammerHeader")
                         Dim MyEnabler As Boolean
-                        e6Zir00q5SUYc05bjEtu.HKB0qqLlROo(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ, MyEnabler)
+                        CaricaDeviceSettings(MyEnabler)
                         lsZOjKFWOh6()
-                        u7m9xa00ThIPqItsxYvl.lbk0nNvQlj5(True)
-                        u7m9xa00ThIPqItsxYvl.uOd00h3D3EK()
+                        SetChangedflag(True)
+                        MakeSaveButtonsAvailable(False)
                     Else
                         ' Reverting to index 1 fires this handler again. With NewKernel still set,
                         ' neither branch matches, so the revert does not prompt again or loop.
                         KernelCombo.SelectedIndex = 1
                     End If
                 End If
-            ElseIf ((KernelCombo.SelectedIndex = 1) And Not (o3Gxkr0IjStCC3rjNF9N.Kr90Oyc5l0T(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ).NewKernel)) Then
+            ElseIf ((KernelCombo.SelectedIndex = 1) And Not (DeviceSettingsList(DeviceKey).NewKernel)) Then
                 If Not (DeviceDataSet.Tables.Contains("PrgProgrammerHeader")) Then
                     Dim myresultrefresh As MsgBoxResult
                     myresultrefresh = MsgBoxResult.Yes
@@ -139,7 +139,7 @@ Partial Friend Class frmDeviceEditor
                         ' The value read back is parsed with ValEsa, and 80 is subtracted. For
                         ' example, 85 gives a KernelID of 5. Convert.ToInt32 throws
                         ' OverflowException if the result is outside the Int32 range.
-                        Dim MyKernelID As Integer = Convert.ToInt32(CDec(ValEsa(u7m9xa00ThIPqItsxYvl.adV0G7loABA(DeviceDataSet, u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.AskKernel_ScrPrg))) - 80)
+                        Dim MyKernelID As Integer = Convert.ToInt32(CDec(ValEsa(CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT2))) - 80)
 
                         ' Only results from 1 to 255 are stored. Anything else leaves the column
                         ' default of 0.
@@ -151,10 +151,10 @@ Partial Friend Class frmDeviceEditor
                         ' so they run with it present.
                         DeviceDataSet.Tables.Add(NewTableShow)
                         Dim MyEnabler As Boolean
-                        e6Zir00q5SUYc05bjEtu.HKB0qqLlROo(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ, MyEnabler)
+                        CaricaDeviceSettings(MyEnabler)
                         lsZOjKFWOh6()
-                        u7m9xa00ThIPqItsxYvl.lbk0nNvQlj5(True)
-                        u7m9xa00ThIPqItsxYvl.uOd00h3D3EK()
+                        SetChangedflag(True)
+                        MakeSaveButtonsAvailable(False)
                     Else
                         ' Reverting to 0 re-enters this handler. Index 0 without NewKernel matches
                         ' neither branch, so nothing else happens.
@@ -262,8 +262,8 @@ Partial Friend Class frmDeviceEditor
                 ' updated, so it uses the new line.
                 DeviceDataSet.Tables("CommunicationLineSettings").Rows(0)("Applied_BitRate") = yFI0UINsd8n.Applied_BitRate_Application_Calculation(DeviceDataSet)
                 Dim MyEn As Boolean
-                e6Zir00q5SUYc05bjEtu.HKB0qqLlROo(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ, MyEn)
-                u7m9xa00ThIPqItsxYvl.uOd00h3D3EK()
+                CaricaDeviceSettings(MyEn)
+                MakeSaveButtonsAvailable(False)
             End If
         End If
         o1TOja3IuqB(True)
@@ -335,8 +335,8 @@ Partial Friend Class frmDeviceEditor
                 ' new line.
                 DeviceDataSet.Tables("CommunicationLineSettings").Rows(0)("Applied_BitRate_Kernel") = yFI0UINsd8n.Applied_BitRate_Kernel_Calculation(DeviceDataSet)
                 Dim MyEn As Boolean
-                e6Zir00q5SUYc05bjEtu.HKB0qqLlROo(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ, MyEn)
-                u7m9xa00ThIPqItsxYvl.uOd00h3D3EK()
+                CaricaDeviceSettings(MyEn)
+                MakeSaveButtonsAvailable(False)
             End If
         End If
         k4BOwRbchvv(True)
@@ -406,12 +406,12 @@ Partial Friend Class frmDeviceEditor
                 Dim OredValue As Integer
                 OredValue = CInt(ValTollerante_EsaDecSeparatori(CanIDBaseToEcu_App.Text, False)) Or IdBitConfigurator
                 CanIDBaseToEcu_App.Text = "0x" + Hex(OredValue)
-                u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(DeviceDataSet, u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.AskApp_BaseCanId_ECUtoPC_Offset, CanIDBaseToEcu_App.Text)
+                CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT1) = CanIDBaseToEcu_App.Text
                 ' The same upper bits are ORed into the PC-to-ECU ID, so both directions share one
                 ' extended prefix.
                 OredValue = CInt(ValTollerante_EsaDecSeparatori(CanIDBaseToPC_App.Text, False)) Or IdBitConfigurator
                 CanIDBaseToPC_App.Text = "0x" + Hex(OredValue)
-                u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(DeviceDataSet, u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.AskApp_BaseCanId_PCtoECU_Offset, CanIDBaseToPC_App.Text)
+                CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT3) = CanIDBaseToPC_App.Text
             Else
                 DeviceDataSet.Tables("CAN_Id").Rows(0)("App_Extended_CAN_Id_Flag") = ExtendedID
                 Dim NewBase As Integer
@@ -420,27 +420,27 @@ Partial Friend Class frmDeviceEditor
                 ' IDs.
                 NewBase = CInt(ValTollerante_EsaDecSeparatori(CanIDBaseToEcu_App.Text, False)) And &H7FF
                 CanIDBaseToEcu_App.Text = "0x" + Hex(NewBase)
-                u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(DeviceDataSet, u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.AskApp_BaseCanId_ECUtoPC_Offset, CanIDBaseToEcu_App.Text)
+                CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT1) = CanIDBaseToEcu_App.Text
                 NewBase = CInt(ValTollerante_EsaDecSeparatori(CanIDBaseToPC_App.Text, False)) And &H7FF
                 CanIDBaseToPC_App.Text = "0x" + Hex(NewBase)
-                u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(DeviceDataSet, u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.AskApp_BaseCanId_PCtoECU_Offset, CanIDBaseToPC_App.Text)
+                CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT3) = CanIDBaseToPC_App.Text
             End If
             Dim CanboolValueChanged As Boolean
 
-            e6Zir00q5SUYc05bjEtu.HKB0qqLlROo(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ, CanboolValueChanged)
+            CaricaDeviceSettings(CanboolValueChanged)
             ' Str adds a leading space to non-negative numbers, which Trim removes. The box shows
             ' the ID in decimal, then in hex.
-            CanAdrBox.Text = Trim(Str(o3Gxkr0IjStCC3rjNF9N.Kr90Oyc5l0T(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ).AskBaseCANId_Application_IDEFI)) + " (0x" + Hex(o3Gxkr0IjStCC3rjNF9N.Kr90Oyc5l0T(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ).AskBaseCANId_Application_IDEFI) + ")"
+            CanAdrBox.Text = Trim(Str(DeviceSettingsList(DeviceKey).AskBaseCANId_Application_IDEFI)) + " (0x" + Hex(DeviceSettingsList(DeviceKey).AskBaseCANId_Application_IDEFI) + ")"
             o1TOja3IuqB(True)
             vRGOwOLgjf2(True)
             UH6OjCI2Gv7()
             o1TOja3IuqB(True)
             vRGOwOLgjf2(True)
             UH6OjCI2Gv7()
-            u7m9xa00ThIPqItsxYvl.lbk0nNvQlj5(True)
-            u7m9xa00ThIPqItsxYvl.Of40GFGBs6N = True
-            u7m9xa00ThIPqItsxYvl.BFO0GL40lTo += vbNewLine + "CAN_Id"
-            u7m9xa00ThIPqItsxYvl.uOd00h3D3EK()
+            SetChangedflag(True)
+            FixedInternalNameModified = True
+            DataModification += vbNewLine + "CAN_Id"
+            MakeSaveButtonsAvailable(False)
         End If
     End Sub
 End Class

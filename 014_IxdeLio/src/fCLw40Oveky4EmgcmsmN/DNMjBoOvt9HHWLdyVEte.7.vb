@@ -49,27 +49,25 @@ Partial Friend Class frmDeviceEditor
                 AskBaseCanId_Kernel_Int = CInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_Kernel.Text), False)) Or AskBaseCanId_Extended_Int
                 ' Hex gives uppercase digits without leading zeros, so 2016 becomes 0x7E0.
                 CanIDBaseToEcu_Kernel.Text = "0x" & Hex(AskBaseCanId_Kernel_Int)
-                q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(DeviceDataSet, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_ToECU, CanIDBaseToEcu_Kernel.Text)
-
+                CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT2) = CanIDBaseToEcu_Kernel.Text
                 AskBaseCanId_Kernel_Int = CInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToPC_Kernel.Text), False)) Or AskBaseCanId_Extended_Int
                 CanIDBaseToPC_Kernel.Text = "0x" & Hex(AskBaseCanId_Kernel_Int)
-                q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(DeviceDataSet, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_FromECU, CanIDBaseToPC_Kernel.Text)
+                CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT4) = CanIDBaseToPC_Kernel.Text
             Else
                 DeviceDataSet.Tables("CAN_Id").Rows(0)("Kernel_Extended_CAN_Id_Flag") = IsCanExtendedKerFrame
                 ' Switching to standard keeps only the low 11 bits. For example, 0x18DA10F1 And
                 ' &H7FF gives 0xF1, so the higher bits are dropped, not rejected.
                 Dim AskBaseCanId_Standard_Int As Integer = CInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_Kernel.Text), False)) And &H7FF
                 CanIDBaseToEcu_Kernel.Text = "0x" & Hex(AskBaseCanId_Standard_Int)
-                q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(DeviceDataSet, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_ToECU, CanIDBaseToEcu_Kernel.Text)
-
+                CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT2) = CanIDBaseToEcu_Kernel.Text
                 AskBaseCanId_Standard_Int = CInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToPC_Kernel.Text), False)) And &H7FF
                 CanIDBaseToPC_Kernel.Text = "0x" & Hex(AskBaseCanId_Standard_Int)
-                q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(DeviceDataSet, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_FromECU, CanIDBaseToPC_Kernel.Text)
+                CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT4) = CanIDBaseToPC_Kernel.Text
             End If
-            dBvjLF0q4XkIe2doe28D.e6Zir00q5SUYc05bjEtu.HKB0qqLlROo(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ, IsValid)
+            CaricaDeviceSettings(IsValid)
             ' Shows AskBaseCANId_Kernel_IDEFI in decimal and then hex, for example 2016 (0x7E0).
             ' Trim removes the leading space that Str puts before positive numbers.
-            CanAdrBox.Text = Trim(Str(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.Kr90Oyc5l0T(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ).AskBaseCANId_Kernel_IDEFI)) & " (0x" & Hex(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.Kr90Oyc5l0T(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ).AskBaseCANId_Kernel_IDEFI) & ")"
+            CanAdrBox.Text = Trim(Str(DeviceSettingsList(DeviceKey).AskBaseCANId_Kernel_IDEFI)) & " (0x" & Hex(DeviceSettingsList(DeviceKey).AskBaseCANId_Kernel_IDEFI) & ")"
 
             k4BOwRbchvv(True)
             CZcOw1tF7Mt(True)
@@ -78,16 +76,16 @@ Partial Friend Class frmDeviceEditor
             CZcOw1tF7Mt(True)
             UH6OjCI2Gv7()
             InvOwB6Nh3c()
-            q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.lbk0nNvQlj5(True)
-            q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.Of40GFGBs6N = True
-            q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.BFO0GL40lTo &= vbCrLf & "CAN_Id"
-            q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.uOd00h3D3EK()
+            SetChangedflag(True)
+            FixedInternalNameModified = True
+            DataModification &= vbCrLf & "CAN_Id"
+            MakeSaveButtonsAvailable(False)
         End If
     End Sub
     Public Sub btrOwbAmfCo()
         Dim kerLine As String
 
-        kerLine = ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.yFI0UINsd8n.GetLine_Kernel(DeviceDataSet)
+        kerLine = SharedVars.ECTDevicesXMLClassObj.GetLine_Kernel(DeviceDataSet)
 
         ' Only the CAN and ETHERNET kernel lines let the user choose. Any other line disables the
         ' combo but keeps its current selection.
@@ -111,8 +109,8 @@ Partial Friend Class frmDeviceEditor
             Dim LISTP As New List(Of String)
 
 
-            If Not ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.cGW0UrTomEW Is Nothing Then
-                LISTP = ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ts60UQV94wR.GetCANBitRateList()
+            If Not SharedVars.MyRemotable32AgentInterfaceObj Is Nothing Then
+                LISTP = SharedVars.MyRemotable32AgentInterfaceObj.GetCANBitRateList()
             Else
                 ' These fallback rates are used only when cGW0UrTomEW is Nothing.
                 LISTP.Add("125")
@@ -128,33 +126,33 @@ Partial Friend Class frmDeviceEditor
             BitRateApp.SelectedIndex = BitRateApp.Items.Count - 1
 
             ' The tooltip follows the stored App_Extended_CAN_Id_Flag, not the frame-format combo.
-            If wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.Kr90Oyc5l0T(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ).App_Extended_CAN_Id_Flag = True Then
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_App, GetLangItem("ToolTip", "TXAPPCANEXTENDEDID", Nothing))
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_App, GetLangItem("ToolTip", "RXAPPCANEXTENDEDID", Nothing))
+            If DeviceSettingsList(DeviceKey).App_Extended_CAN_Id_Flag = True Then
+                ToolTip1.SetToolTip(CanIDBaseToEcu_App, GetLangItem("ToolTip", "TXAPPCANEXTENDEDID", Nothing))
+                ToolTip1.SetToolTip(CanIDBaseToPC_App, GetLangItem("ToolTip", "RXAPPCANEXTENDEDID", Nothing))
             Else
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_App, GetLangItem("ToolTip", "TXAPPCANID", Nothing))
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_App, GetLangItem("ToolTip", "RXAPPCANID", Nothing))
+                ToolTip1.SetToolTip(CanIDBaseToEcu_App, GetLangItem("ToolTip", "TXAPPCANID", Nothing))
+                ToolTip1.SetToolTip(CanIDBaseToPC_App, GetLangItem("ToolTip", "RXAPPCANID", Nothing))
             End If
         ElseIf LineApp.SelectedIndex = 1 Then
 
             ' Items 0 to 3 are overwritten in place, so the list must already hold at least four
             ' entries.
-            BitRateApp.Items(0) = Trim(Str(DorroLio.SharedConstants.K_BITRATE.K_BITRATE_9600))
-            BitRateApp.Items(1) = Trim(Str(DorroLio.SharedConstants.K_BITRATE.K_BITRATE_19200))
-            BitRateApp.Items(2) = Trim(Str(DorroLio.SharedConstants.K_BITRATE.K_BITRATE_38400))
-            BitRateApp.Items(3) = Trim(Str(DorroLio.SharedConstants.K_BITRATE.K_BITRATE_57600))
+            BitRateApp.Items(0) = Trim(Str(DorroLio.SharedConstants.K_BITRATE.K9600))
+            BitRateApp.Items(1) = Trim(Str(DorroLio.SharedConstants.K_BITRATE.K19200))
+            BitRateApp.Items(2) = Trim(Str(DorroLio.SharedConstants.K_BITRATE.K38400))
+            BitRateApp.Items(3) = Trim(Str(DorroLio.SharedConstants.K_BITRATE.K57600))
             If BitRateApp.Items.Count > 4 Then
                 BitRateApp.Items.RemoveAt(4)
             End If
 
-            XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_App, GetLangItem("ToolTip", "KLINEID", Nothing))
-            XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_App, GetLangItem("ToolTip", "KLINEID", Nothing))
+            ToolTip1.SetToolTip(CanIDBaseToEcu_App, GetLangItem("ToolTip", "KLINEID", Nothing))
+            ToolTip1.SetToolTip(CanIDBaseToPC_App, GetLangItem("ToolTip", "KLINEID", Nothing))
         ElseIf LineApp.SelectedIndex = 2 Then
             Dim LISTP As New List(Of String)
 
 
-            If Not ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.cGW0UrTomEW Is Nothing Then
-                LISTP = ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ts60UQV94wR.GetCANBitRateList()
+            If Not SharedVars.MyRemotable32AgentInterfaceObj Is Nothing Then
+                LISTP = SharedVars.MyRemotable32AgentInterfaceObj.GetCANBitRateList()
             Else
                 LISTP.Add("125")
                 LISTP.Add("250")
@@ -166,12 +164,12 @@ Partial Friend Class frmDeviceEditor
             BitRateApp.Items.AddRange(LISTP.ToArray)
             BitRateApp.SelectedIndex = BitRateApp.Items.Count - 1
 
-            If wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.Kr90Oyc5l0T(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ).App_Extended_CAN_Id_Flag = True Then
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_App, GetLangItem("ToolTip", "TXAPPCANEXTENDEDID", Nothing))
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_App, GetLangItem("ToolTip", "RXAPPCANEXTENDEDID", Nothing))
+            If DeviceSettingsList(DeviceKey).App_Extended_CAN_Id_Flag = True Then
+                ToolTip1.SetToolTip(CanIDBaseToEcu_App, GetLangItem("ToolTip", "TXAPPCANEXTENDEDID", Nothing))
+                ToolTip1.SetToolTip(CanIDBaseToPC_App, GetLangItem("ToolTip", "RXAPPCANEXTENDEDID", Nothing))
             Else
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_App, GetLangItem("ToolTip", "TXAPPCANID", Nothing))
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_App, GetLangItem("ToolTip", "RXAPPCANID", Nothing))
+                ToolTip1.SetToolTip(CanIDBaseToEcu_App, GetLangItem("ToolTip", "TXAPPCANID", Nothing))
+                ToolTip1.SetToolTip(CanIDBaseToPC_App, GetLangItem("ToolTip", "RXAPPCANID", Nothing))
             End If
         Else
 
@@ -182,8 +180,8 @@ Partial Friend Class frmDeviceEditor
 
         If LineKer.SelectedIndex = 0 Then
             Dim LISTP As New List(Of String)
-            If Not ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.cGW0UrTomEW Is Nothing Then
-                LISTP = ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ts60UQV94wR.GetCANBitRateList()
+            If Not SharedVars.MyRemotable32AgentInterfaceObj Is Nothing Then
+                LISTP = SharedVars.MyRemotable32AgentInterfaceObj.GetCANBitRateList()
 
             Else
                 LISTP.Add("125")
@@ -197,29 +195,29 @@ Partial Friend Class frmDeviceEditor
 
             ' The tooltip follows the stored Kernel_Extended_CAN_Id_Flag, not the frame-format
             ' combo.
-            If wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.Kr90Oyc5l0T(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ).Kernel_Extended_CAN_Id_Flag = True Then
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_Kernel, GetLangItem("ToolTip", "TXKERCANEXTENDEDID", Nothing))
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_Kernel, GetLangItem("ToolTip", "RXKERCANEXTENDEDID", Nothing))
+            If DeviceSettingsList(DeviceKey).Kernel_Extended_CAN_Id_Flag = True Then
+                ToolTip1.SetToolTip(CanIDBaseToEcu_Kernel, GetLangItem("ToolTip", "TXKERCANEXTENDEDID", Nothing))
+                ToolTip1.SetToolTip(CanIDBaseToPC_Kernel, GetLangItem("ToolTip", "RXKERCANEXTENDEDID", Nothing))
             Else
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_Kernel, GetLangItem("ToolTip", "TXKERCANID", Nothing))
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_Kernel, GetLangItem("ToolTip", "RXKERCANID", Nothing))
+                ToolTip1.SetToolTip(CanIDBaseToEcu_Kernel, GetLangItem("ToolTip", "TXKERCANID", Nothing))
+                ToolTip1.SetToolTip(CanIDBaseToPC_Kernel, GetLangItem("ToolTip", "RXKERCANID", Nothing))
             End If
         ElseIf LineKer.SelectedIndex = 1 Then
 
-            BitRateKer.Items(0) = Trim(Str(DorroLio.SharedConstants.K_BITRATE.K_BITRATE_9600))
-            BitRateKer.Items(1) = Trim(Str(DorroLio.SharedConstants.K_BITRATE.K_BITRATE_19200))
-            BitRateKer.Items(2) = Trim(Str(DorroLio.SharedConstants.K_BITRATE.K_BITRATE_38400))
-            BitRateKer.Items(3) = Trim(Str(DorroLio.SharedConstants.K_BITRATE.K_BITRATE_57600))
+            BitRateKer.Items(0) = Trim(Str(DorroLio.SharedConstants.K_BITRATE.K9600))
+            BitRateKer.Items(1) = Trim(Str(DorroLio.SharedConstants.K_BITRATE.K19200))
+            BitRateKer.Items(2) = Trim(Str(DorroLio.SharedConstants.K_BITRATE.K38400))
+            BitRateKer.Items(3) = Trim(Str(DorroLio.SharedConstants.K_BITRATE.K57600))
             If BitRateKer.Items.Count > 4 Then
                 BitRateKer.Items.RemoveAt(4)
             End If
 
-            XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_Kernel, GetLangItem("ToolTip", "KLINEID", Nothing))
-            XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_Kernel, GetLangItem("ToolTip", "KLINEID", Nothing))
+            ToolTip1.SetToolTip(CanIDBaseToEcu_Kernel, GetLangItem("ToolTip", "KLINEID", Nothing))
+            ToolTip1.SetToolTip(CanIDBaseToPC_Kernel, GetLangItem("ToolTip", "KLINEID", Nothing))
         ElseIf LineKer.SelectedIndex = 2 Then
             Dim LISTP As New List(Of String)
-            If Not ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.cGW0UrTomEW Is Nothing Then
-                LISTP = ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.ts60UQV94wR.GetCANBitRateList()
+            If Not SharedVars.MyRemotable32AgentInterfaceObj Is Nothing Then
+                LISTP = SharedVars.MyRemotable32AgentInterfaceObj.GetCANBitRateList()
 
             Else
                 LISTP.Add("125")
@@ -231,12 +229,12 @@ Partial Friend Class frmDeviceEditor
             BitRateKer.Items.AddRange(LISTP.ToArray)
             BitRateKer.SelectedIndex = BitRateKer.Items.Count - 1
 
-            If wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.Kr90Oyc5l0T(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ).Kernel_Extended_CAN_Id_Flag = True Then
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_Kernel, GetLangItem("ToolTip", "TXKERCANEXTENDEDID", Nothing))
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_Kernel, GetLangItem("ToolTip", "RXKERCANEXTENDEDID", Nothing))
+            If DeviceSettingsList(DeviceKey).Kernel_Extended_CAN_Id_Flag = True Then
+                ToolTip1.SetToolTip(CanIDBaseToEcu_Kernel, GetLangItem("ToolTip", "TXKERCANEXTENDEDID", Nothing))
+                ToolTip1.SetToolTip(CanIDBaseToPC_Kernel, GetLangItem("ToolTip", "RXKERCANEXTENDEDID", Nothing))
             Else
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToEcu_Kernel, GetLangItem("ToolTip", "TXKERCANID", Nothing))
-                XBP0aqZCJ04().SetToolTip(CanIDBaseToPC_Kernel, GetLangItem("ToolTip", "RXKERCANID", Nothing))
+                ToolTip1.SetToolTip(CanIDBaseToEcu_Kernel, GetLangItem("ToolTip", "TXKERCANID", Nothing))
+                ToolTip1.SetToolTip(CanIDBaseToPC_Kernel, GetLangItem("ToolTip", "RXKERCANID", Nothing))
             End If
         End If
 
@@ -251,7 +249,7 @@ Partial Friend Class frmDeviceEditor
     Public Sub k4BOwRbchvv(Optional ByVal e As Boolean = True)
         Dim CanIDBaseToEcu_Kernel_BaseId_Int As Integer
         ' On lines other than CAN, ETHERNET and K-LINE, both colours stay as they were.
-        Select Case ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.yFI0UINsd8n.GetLine_Kernel(DeviceDataSet)
+        Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_Kernel(DeviceDataSet)
             Case "CAN", "ETHERNET"
                 Dim CanIDBaseToEcu_Kernel_IdxByteOthers As Integer
                 Dim CanIDEsaEstesoPossibile_Int As Integer
@@ -260,7 +258,7 @@ Partial Friend Class frmDeviceEditor
 
                 ' Blue text marks a value that differs from the stored one. Parsed numbers are
                 ' compared, not the raw strings.
-                If CalneZa.StringModule.ValTollerante_EsaDecSeparatori(q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.adV0G7loABA(DeviceDataSet, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_ToECU), False) <> CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_Kernel.Text), False) Then
+                If CalneZa.StringModule.ValTollerante_EsaDecSeparatori(CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT2), False) <> CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_Kernel.Text), False) Then
                     CanIDBaseToEcu_Kernel.ForeColor = Drawing.Color.Blue
                 Else
                     CanIDBaseToEcu_Kernel.ForeColor = Drawing.Color.Black
@@ -284,7 +282,7 @@ Partial Friend Class frmDeviceEditor
                             ' 11 and 29 are the standard and extended CAN identifier widths. The
                             ' width decides which range check applies below.
                             CanIDBaseToEcu_Kernel_IdxByteOthers = 11
-                            If wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.Kr90Oyc5l0T(wRIFTp0IwkHmr7fZVdm5.o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ).Kernel_Extended_CAN_Id_Flag Then
+                            If DeviceSettingsList(DeviceKey).Kernel_Extended_CAN_Id_Flag Then
                                 CalneZa.EvneZa.EstrapolaDatiDaIdEstesoSingolo(CanIDEsaEstesoPossibile_Int, CanIDBaseToEcu_Kernel_BaseId_Int, EiMOtTj2YsP)
                                 ' An extended CAN identifier is an 11-bit base plus an 18-bit
                                 ' extension, and 262143 (0x3FFFF) is the largest 18-bit value.
@@ -297,7 +295,7 @@ Partial Friend Class frmDeviceEditor
 
                             If IsVal Then
 
-                                Select Case ih5asD0mM7B70KxbL2Fj.qwGcfJ0m96ofEbN22S5D.yFI0UINsd8n.GetLine_Kernel(DeviceDataSet)
+                                Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_Kernel(DeviceDataSet)
                                     Case "CAN"
                                         ' And binds tighter than Or in Visual Basic, so an
                                         ' extended ID (width 29) passes here whatever its base.
@@ -340,7 +338,7 @@ Partial Friend Class frmDeviceEditor
                 End If
             Case "K-LINE"
 
-                If CalneZa.StringModule.ValTollerante_EsaDecSeparatori(q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.adV0G7loABA(DeviceDataSet, q1gJyK00PWjgb7o8FjR0.u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.Kernel_CAN_Id_ToECU), False) <> CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_Kernel.Text), False) Then
+                If CalneZa.StringModule.ValTollerante_EsaDecSeparatori(CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT2), False) <> CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_Kernel.Text), False) Then
                     CanIDBaseToEcu_Kernel.ForeColor = Drawing.Color.Blue
                 Else
                     CanIDBaseToEcu_Kernel.ForeColor = Drawing.Color.Black

@@ -7,7 +7,7 @@ Imports CalneZa.CommonModuleAC
 Imports CalneZa.StringModule.TypedPrivateEncodings
 
 Namespace fCLw40Oveky4EmgcmsmN
-Partial Friend Class DistribuzioneCanId
+Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 
     Private App_CAN_Id_Base_Old, App_CAN_Id_Base_New As Integer
@@ -24,26 +24,26 @@ Partial Friend Class DistribuzioneCanId
 
         ' metto su schermo i dati coerenti
 
-        _stringa = Project_Def(PC_Host, AskId_App_DefaultIndex)
+        _stringa = CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT1)
         _valoreDouble = ValTollerante_EsaDecSeparatori(_stringa, False)
         ' Compared as parsed numbers, not as text, so the save runs only when the value itself
         ' differs from the repository.
         If _valoreDouble <> ValTollerante_EsaDecSeparatori(CanIDBaseToEcu_App.Text, False) Then
             If CanIDBaseToEcu_App.BackColor = White Then
-                Project_Def(PC_Host, AskId_App_DefaultIndex) = CanIDBaseToEcu_App.Text
-                Save_System_Repository(Pint, _stringaPerSuperDebugPrint)
+                CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT1) = CanIDBaseToEcu_App.Text
+                SetChangedflag(True)
 
                 ' Str puts a leading space before positive numbers, hence the Trim; for example
                 ' 1536 shows as "1536 (0x600)".
-                CanAdrBox.Text = Trim(Str(PrjType(Pint).AskBaseCANId_Application_IDEFI)) & " (0x" & Hex(PrjType(Pint).AskBaseCANId_Application_IDEFI) & ")"
-                Project_Def_Refresh()
+                CanAdrBox.Text = Trim(Str(DeviceSettingsList(DeviceKey).AskBaseCANId_Application_IDEFI)) & " (0x" & Hex(DeviceSettingsList(DeviceKey).AskBaseCANId_Application_IDEFI) & ")"
+                CaricaDeviceSettings(False)
             End If
         End If
 
         CanIDBaseToEcu_App.BackColor = White
         CanIDBaseToEcu_App.ForeColor = Black
         ' Must come after the save above, because it overwrites whatever was typed.
-        CanIDBaseToEcu_App.Text = Project_Def(PC_Host, AskId_App_DefaultIndex)
+        CanIDBaseToEcu_App.Text = CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT1)
 
         CheckClickApplication_App_2_ECU_CANbox(True)
         TextChanged_App(True)
@@ -60,7 +60,7 @@ Partial Friend Class DistribuzioneCanId
         If form_already_loaded Then
 
             Dim valoreInRegistroInesadecimale As Double
-            valoreInRegistroInesadecimale = ValTollerante_EsaDecSeparatori(Project_Def(PC_Host, AskId_Kernel_DefaultIndex), False)
+            valoreInRegistroInesadecimale = ValTollerante_EsaDecSeparatori(CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT2), False)
             Dim valoreInBoxInesadecimale As Double
             valoreInBoxInesadecimale = ValTollerante_EsaDecSeparatori(CanIDBaseToEcu_Kernel.Text, False)
 
@@ -85,7 +85,7 @@ Partial Friend Class DistribuzioneCanId
                     valueOk = True
                     baseBits = 11
 
-                    If PrjType(Pint).Kernel_Extended_CAN_Id_Flag Then
+                    If DeviceSettingsList(DeviceKey).Kernel_Extended_CAN_Id_Flag Then
                         ' Fills idFinalPart and Kernel_CAN_Id_Base_New from TempValue; the base
                         ' must fit in 18 bits (262143 = 2^18 - 1), and 11 + 18 gives the 29-bit
                         ' limit.
@@ -99,7 +99,7 @@ Partial Friend Class DistribuzioneCanId
 
                     ' verifico validita' rispetto al protocollo scelto
                     If valueOk Then
-                        Select Case lib_a2lgen.GetLine_Kernel(PC_Host)
+                        Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_Kernel(PC_Host)
                             Case "CAN"
                                 valueOk = ((baseBits = 29) Or (idFinalPart >= 0 And idFinalPart <= 65535))
                             Case "ETHERNET"
@@ -160,13 +160,13 @@ Partial Friend Class DistribuzioneCanId
         Dim _valoreDouble As Double
 
         ' metto su schermo i dati coerenti
-        _stringa = Project_Def(PC_Host, AskId_Kernel_DefaultIndex)
+        _stringa = CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT2)
         _valoreDouble = ValTollerante_EsaDecSeparatori(_stringa, False)
         If _valoreDouble <> ValTollerante_EsaDecSeparatori(CanIDBaseToEcu_Kernel.Text, False) Then
             If CanIDBaseToEcu_Kernel.BackColor = White Then
-                Project_Def(PC_Host, AskId_Kernel_DefaultIndex) = CanIDBaseToEcu_Kernel.Text
-                Save_System_Repository(Pint, _stringaPerSuperDebugPrint)
-                Project_Def_Refresh()
+                CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT2) = CanIDBaseToEcu_Kernel.Text
+                SetChangedflag(True)
+                CaricaDeviceSettings(False)
             End If
         End If
 
@@ -174,7 +174,7 @@ Partial Friend Class DistribuzioneCanId
         CanIDBaseToEcu_Kernel.ForeColor = Black
         ' The repository value is trimmed before display; the App box in Showing is loaded without
         ' Trim.
-        CanIDBaseToEcu_Kernel.Text = Project_Def(PC_Host, AskId_Kernel_DefaultIndex).Trim()
+        CanIDBaseToEcu_Kernel.Text = CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT2).Trim()
 
         TextChanged_Kernel(True)
         CheckClickApplication_Kernel_2_ECU_CANbox(True)
@@ -195,9 +195,9 @@ Partial Friend Class DistribuzioneCanId
     Public Sub Formattazione()
 
         ' metto anche il resto nella sua forma // QUINDI ABBIAMO QUI GIA' COERENZA NELLO SCHERMO E NEL REPOSITORY
-        Select Case lib_a2lgen.GetLine_App(PC_Host)
+        Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_App(PC_Host)
             Case "CAN", "ETHERNET"
-                If PrjType(Pint).App_Extended_CAN_Id_Flag Then
+                If DeviceSettingsList(DeviceKey).App_Extended_CAN_Id_Flag Then
                     If (App_CAN_Id_Base_New <> App_CAN_Id_Base_Old) Then
                         CanIDBaseToEcu_App.BackColor = Red
                         CanIDBaseToPC_App.BackColor = Red
@@ -207,7 +207,7 @@ Partial Friend Class DistribuzioneCanId
             Case Else
         End Select
 
-        Select Case lib_a2lgen.GetLine_Kernel(PC_Host)
+        Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_Kernel(PC_Host)
             Case "CAN", "ETHERNET"
 
             Case "K-LINE"
@@ -222,7 +222,7 @@ Partial Friend Class DistribuzioneCanId
         If form_already_loaded Then
 
             Dim valoreInRegistroInesadecimale As Double
-            valoreInRegistroInesadecimale = ValTollerante_EsaDecSeparatori(Project_Def(PC_Host, AskId_Kernel_ServiceToolIndex), False)
+            valoreInRegistroInesadecimale = ValTollerante_EsaDecSeparatori(CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT4), False)
             Dim valoreInBoxInesadecimale As Double
             valoreInBoxInesadecimale = ValTollerante_EsaDecSeparatori(CanIDBaseToPC_Kernel.Text, False)
 
@@ -245,7 +245,7 @@ Partial Friend Class DistribuzioneCanId
                     valueOk = True
                     baseBits = 11
 
-                    If PrjType(Pint).Kernel_Extended_CAN_Id_Flag Then
+                    If DeviceSettingsList(DeviceKey).Kernel_Extended_CAN_Id_Flag Then
                         EstrapolaDatiDaIdEstesoSingolo(TempValue, idFinalPart, Kernel_CAN_Id_Base_New)
                         valueOk = Kernel_CAN_Id_Base_New <= 262143
                         baseBits = 29
@@ -256,7 +256,7 @@ Partial Friend Class DistribuzioneCanId
 
                     ' verifico validita' rispetto al protocollo scelto
                     If valueOk Then
-                        Select Case lib_a2lgen.GetLine_Kernel(PC_Host)
+                        Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_Kernel(PC_Host)
                             Case "CAN"
                                 valueOk = ((baseBits = 29) Or (idFinalPart >= 0 And idFinalPart <= 65535))
                             Case "ETHERNET"
@@ -309,20 +309,20 @@ Partial Friend Class DistribuzioneCanId
         Dim _valoreDouble As Double
 
         ' metto su schermo i dati coerenti
-        _stringa = Project_Def(PC_Host, AskId_Kernel_ServiceToolIndex)
+        _stringa = CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT4)
         _valoreDouble = ValTollerante_EsaDecSeparatori(_stringa, False)
         ' Same save rule as Showing: the value must differ numerically and the box must be White.
         If _valoreDouble <> ValTollerante_EsaDecSeparatori(CanIDBaseToPC_Kernel.Text, False) Then
             If CanIDBaseToPC_Kernel.BackColor = White Then
-                Project_Def(PC_Host, AskId_Kernel_ServiceToolIndex) = CanIDBaseToPC_Kernel.Text
-                Save_System_Repository(Pint, _stringaPerSuperDebugPrint)
-                Project_Def_Refresh()
+                CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT4) = CanIDBaseToPC_Kernel.Text
+                SetChangedflag(True)
+                CaricaDeviceSettings(False)
             End If
         End If
 
         CanIDBaseToPC_Kernel.BackColor = White
         CanIDBaseToPC_Kernel.ForeColor = Black
-        CanIDBaseToPC_Kernel.Text = Project_Def(PC_Host, AskId_Kernel_ServiceToolIndex).Trim()
+        CanIDBaseToPC_Kernel.Text = CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT4).Trim()
 
         TextChanged_Kernel(True)
         CheckClickApplication_Kernel_2_ECU_CANbox(True)
@@ -355,13 +355,13 @@ Partial Friend Class DistribuzioneCanId
         '/////////////////////////////////////////
         ' black and red logic
         '/////////////////////////////////////////
-        Select Case lib_a2lgen.GetLine_App(PC_Host)
+        Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_App(PC_Host)
             Case "CAN", "ETHERNET"
                 Dim App_Can_Id_dec As Integer
 
 
                 ' logica di ingresso
-                Value_app = ValTollerante_EsaDecSeparatori(Project_Def(PC_Host, AskId_App_ServiceToolIndex), False)
+                Value_app = ValTollerante_EsaDecSeparatori(CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT3), False)
                 Value_to_commpare = ValTollerante_EsaDecSeparatori(CanIDBaseToPC_App.Text, False)
 
                 If Value_app <> Value_to_commpare Then
@@ -380,7 +380,7 @@ Partial Friend Class DistribuzioneCanId
                         valueOk = True
                         Dim baseBits As Integer = 11
 
-                        If PrjType(Pint).App_Extended_CAN_Id_Flag Then
+                        If DeviceSettingsList(DeviceKey).App_Extended_CAN_Id_Flag Then
                             ' Sets App_CAN_Id_Base_New, which Formattazione compares to decide on
                             ' the red override.
                             EstrapolaDatiDaIdEstesoSingolo(TempValue, App_Can_Id_dec, App_CAN_Id_Base_New)
@@ -411,7 +411,7 @@ Partial Friend Class DistribuzioneCanId
             Case "K-LINE"
 
                 ' logica di ingresso
-                Value_app = ValTollerante_EsaDecSeparatori(Project_Def(PC_Host, AskId_App_ServiceToolIndex), False)
+                Value_app = ValTollerante_EsaDecSeparatori(CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT3), False)
                 Value_to_commpare = ValTollerante_EsaDecSeparatori(CanIDBaseToPC_App.Text, False)
 
                 If Value_app <> Value_to_commpare Then

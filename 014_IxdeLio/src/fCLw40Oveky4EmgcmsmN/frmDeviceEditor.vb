@@ -48,7 +48,7 @@ Partial Friend Class frmDeviceEditor
 
         SetChangedflag(False)
 
-        LogEvent("inizio load", False)
+        WriteLog("inizio load", False)
 
 
         Dim g As Graphics = Me.CreateGraphics()
@@ -99,16 +99,16 @@ Partial Friend Class frmDeviceEditor
         '*****DEVICE EDITOR****'
         '****CONTROLLO NOME DEVICE*****'
 
-        If DeviceDataSet.DataSetName <> DeviceDbManager.GetDevice_BaseNameFromDeviceDatabaseIndex(extern_shared_IndiceDevice) Then
+        If DeviceDataSet.DataSetName <> SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseNameFromDeviceDatabaseIndex(extern_shared_IndiceDevice) Then
             ' Message 38 receives the stored name first and the database name second. The stored
             ' name is then overwritten, and the change is flagged so it is saved.
             Dim ss(1) As String
             ss(0) = DeviceDataSet.DataSetName
-            ss(1) = DeviceDbManager.GetDevice_BaseNameFromDeviceDatabaseIndex(extern_shared_IndiceDevice)
+            ss(1) = SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseNameFromDeviceDatabaseIndex(extern_shared_IndiceDevice)
 
             Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 38, ss)
             ' The name from the database index always wins over the name stored in the file.
-            DeviceDataSet.DataSetName = DeviceDbManager.GetDevice_BaseNameFromDeviceDatabaseIndex(extern_shared_IndiceDevice)
+            DeviceDataSet.DataSetName = SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseNameFromDeviceDatabaseIndex(extern_shared_IndiceDevice)
             AziendaDeviceModified(True)
             FixedInternalNameModified = True
             DataModification &= vbNewLine & "fixed internal name"
@@ -131,7 +131,7 @@ Partial Friend Class frmDeviceEditor
             DataModification &= vbNewLine & "Version"
         End If
 
-        LogEvent("caricamento - finiti controlli su checksum e versione", False)
+        WriteLog("caricamento - finiti controlli su checksum e versione", False)
 
         '******************'
         Carica_Dati_init1_controlli()
@@ -141,7 +141,7 @@ Partial Friend Class frmDeviceEditor
 
         Carica_Dati_init1_finale()
 
-        LogEvent("caricamento - entro in form", False)
+        WriteLog("caricamento - entro in form", False)
 
         'Entro in form
         EF.UpdateNumber(22, -1)
@@ -235,7 +235,7 @@ Partial Friend Class frmDeviceEditor
         TabPageCalibrationCuboids.Text = GetLangItem("frmDeviceEditor", "TAB_CUBOIDS", Nothing)
         TabPageCalibrationSharedAxes.Text = GetLangItem("frmDeviceEditor", "TAB_SHAREDAXES", Nothing)
         'fine inserimento tasti traduzioni'
-        CreateToolTip.SetToolTip(ProtocolTypeBox, GetLangItem("ToolTip", "PROTOCOLTYPE", Nothing))
+        ToolTip1.SetToolTip(ProtocolTypeBox, GetLangItem("ToolTip", "PROTOCOLTYPE", Nothing))
 
         Dim ToolTipProtocol As String = ""
         ' The protocol tooltip is built from info.xml in the folder of the file recorded in the
@@ -280,13 +280,13 @@ Partial Friend Class frmDeviceEditor
             End If
         End If
         If ToolTipProtocol <> "" Then
-            CreateToolTip.SetToolTip(ProtocolTypeBox, ToolTipProtocol)
+            ToolTip1.SetToolTip(ProtocolTypeBox, ToolTipProtocol)
         End If
-        CreateToolTip.SetToolTip(EcuInfoBox, GetLangItem("ToolTip", "ECUINFO", Nothing))
+        ToolTip1.SetToolTip(EcuInfoBox, GetLangItem("ToolTip", "ECUINFO", Nothing))
 
         AddHandler ProtocolTypeBox.MouseEnter, AddressOf ProtocolTypeBox_MouseEnter
         AddHandler ProtocolTypeBox.MouseLeave, AddressOf ProtocolTypeBox_MouseLeave
-        LogEvent("caricamento - settati parametri grafici", False)
+        WriteLog("caricamento - settati parametri grafici", False)
 
         'inserimento tasti traduzioni'
         EF.UpdateNumber(24, -1)
@@ -322,7 +322,7 @@ Partial Friend Class frmDeviceEditor
         InserimentoLimitazioniCampiCountsDIDCalibration()
         ControlloParentLayoutCalTablesLayout()
 
-        LogEvent("caricamento - fine verifiche su parametri comunicazione", False)
+        WriteLog("caricamento - fine verifiche su parametri comunicazione", False)
 
         'Carica UnderLying Sections'
         Load_UnderLying_Section()
@@ -339,7 +339,7 @@ Partial Friend Class frmDeviceEditor
         Dim ModifSett As Boolean = False
         ' The line names returned in ECU_i0 and ECU_i1 drive the label and list choices below.
         ' ApplicativoBitrate and KernelBitrate are matched against the bitrate lists further down.
-        DeviceDbManager.Carica_BitRate(DeviceDataSet, ApplicativoBitrate, KernelBitrate, DeviceRowIndex, ECU_i0, ECU_i1, PcToEcuMsgID, EcuToPcMsgID, ModifSett)
+        SharedVars.ECTDevicesXMLClassObj.Carica_BitRate(DeviceDataSet, ApplicativoBitrate, KernelBitrate, DeviceRowIndex, ECU_i0, ECU_i1, PcToEcuMsgID, EcuToPcMsgID, ModifSett)
         If ModifSett = True Then
             AziendaDeviceModified(True)
             FixedInternalNameModified = True
@@ -483,24 +483,24 @@ Partial Friend Class frmDeviceEditor
                 ' Index 1 of the frame-format list is CANFRAME02 (extended IDs) and index 0 is
                 ' CANFRAME01. K-Line and Ethernet always use index 0.
                 CANFRAMEFORMATLIST_APP.SelectedIndex = 1
-                CreateToolTip.SetToolTip(CanIDBaseToEcu_App, GetLangItem("ToolTip", "TXAPPCANEXTENDEDID", Nothing))
-                CreateToolTip.SetToolTip(CanIDBaseToPC_App, GetLangItem("ToolTip", "RXAPPCANEXTENDEDID", Nothing))
+                ToolTip1.SetToolTip(CanIDBaseToEcu_App, GetLangItem("ToolTip", "TXAPPCANEXTENDEDID", Nothing))
+                ToolTip1.SetToolTip(CanIDBaseToPC_App, GetLangItem("ToolTip", "RXAPPCANEXTENDEDID", Nothing))
             Else
                 CANFRAMEFORMATLIST_APP.SelectedIndex = 0
-                CreateToolTip.SetToolTip(CanIDBaseToEcu_App, GetLangItem("ToolTip", "TXAPPCANID", Nothing))
-                CreateToolTip.SetToolTip(CanIDBaseToPC_App, GetLangItem("ToolTip", "RXAPPCANID", Nothing))
+                ToolTip1.SetToolTip(CanIDBaseToEcu_App, GetLangItem("ToolTip", "TXAPPCANID", Nothing))
+                ToolTip1.SetToolTip(CanIDBaseToPC_App, GetLangItem("ToolTip", "RXAPPCANID", Nothing))
             End If
         ElseIf Me.LineApp.SelectedIndex = 1 Then
             Me.BitRateApp.Items.Clear()
             ' Str() yields a leading space, which Trim removes; the matching loop below depends on
             ' it.
-            Me.BitRateApp.Items.Add(Trim(Str(SharedConstants.K_BITRATE.K_BITRATE_9600)))
-            Me.BitRateApp.Items.Add(Trim(Str(SharedConstants.K_BITRATE.K_BITRATE_19200)))
-            Me.BitRateApp.Items.Add(Trim(Str(SharedConstants.K_BITRATE.K_BITRATE_38400)))
-            Me.BitRateApp.Items.Add(Trim(Str(SharedConstants.K_BITRATE.K_BITRATE_57600)))
+            Me.BitRateApp.Items.Add(Trim(Str(SharedConstants.K_BITRATE.K9600)))
+            Me.BitRateApp.Items.Add(Trim(Str(SharedConstants.K_BITRATE.K19200)))
+            Me.BitRateApp.Items.Add(Trim(Str(SharedConstants.K_BITRATE.K38400)))
+            Me.BitRateApp.Items.Add(Trim(Str(SharedConstants.K_BITRATE.K57600)))
             CANFRAMEFORMATLIST_APP.SelectedIndex = 0
-            CreateToolTip.SetToolTip(CanIDBaseToEcu_App, GetLangItem("ToolTip", "KLINEID", Nothing))
-            CreateToolTip.SetToolTip(CanIDBaseToPC_App, GetLangItem("ToolTip", "KLINEID", Nothing))
+            ToolTip1.SetToolTip(CanIDBaseToEcu_App, GetLangItem("ToolTip", "KLINEID", Nothing))
+            ToolTip1.SetToolTip(CanIDBaseToPC_App, GetLangItem("ToolTip", "KLINEID", Nothing))
         Else
             CANFRAMEFORMATLIST_APP.SelectedIndex = 0
         End If
@@ -519,22 +519,22 @@ Partial Friend Class frmDeviceEditor
             Me.BitRateKer.Items.AddRange(BitrateList.ToArray)
             If DeviceSettingsList(DeviceKey).Kernel_Extended_CAN_Id_Flag Then
                 CANFRAMEFORMATLIST_KER.SelectedIndex = 1
-                CreateToolTip.SetToolTip(CanIDBaseToEcu_Kernel, GetLangItem("ToolTip", "TXKERCANEXTENDEDID", Nothing))
-                CreateToolTip.SetToolTip(CanIDBaseToPC_Kernel, GetLangItem("ToolTip", "RXKERCANEXTENDEDID", Nothing))
+                ToolTip1.SetToolTip(CanIDBaseToEcu_Kernel, GetLangItem("ToolTip", "TXKERCANEXTENDEDID", Nothing))
+                ToolTip1.SetToolTip(CanIDBaseToPC_Kernel, GetLangItem("ToolTip", "RXKERCANEXTENDEDID", Nothing))
             Else
                 CANFRAMEFORMATLIST_KER.SelectedIndex = 0
-                CreateToolTip.SetToolTip(CanIDBaseToEcu_Kernel, GetLangItem("ToolTip", "TXKERCANID", Nothing))
-                CreateToolTip.SetToolTip(CanIDBaseToPC_Kernel, GetLangItem("ToolTip", "RXKERCANID", Nothing))
+                ToolTip1.SetToolTip(CanIDBaseToEcu_Kernel, GetLangItem("ToolTip", "TXKERCANID", Nothing))
+                ToolTip1.SetToolTip(CanIDBaseToPC_Kernel, GetLangItem("ToolTip", "RXKERCANID", Nothing))
             End If
         ElseIf LineKer.SelectedIndex = 1 Then
             Me.BitRateKer.Items.Clear()
-            Me.BitRateKer.Items.Add(Trim(Str(SharedConstants.K_BITRATE.K_BITRATE_9600)))
-            Me.BitRateKer.Items.Add(Trim(Str(SharedConstants.K_BITRATE.K_BITRATE_19200)))
-            Me.BitRateKer.Items.Add(Trim(Str(SharedConstants.K_BITRATE.K_BITRATE_38400)))
-            Me.BitRateKer.Items.Add(Trim(Str(SharedConstants.K_BITRATE.K_BITRATE_57600)))
+            Me.BitRateKer.Items.Add(Trim(Str(SharedConstants.K_BITRATE.K9600)))
+            Me.BitRateKer.Items.Add(Trim(Str(SharedConstants.K_BITRATE.K19200)))
+            Me.BitRateKer.Items.Add(Trim(Str(SharedConstants.K_BITRATE.K38400)))
+            Me.BitRateKer.Items.Add(Trim(Str(SharedConstants.K_BITRATE.K57600)))
             CANFRAMEFORMATLIST_KER.SelectedIndex = 0
-            CreateToolTip.SetToolTip(CanIDBaseToEcu_Kernel, GetLangItem("ToolTip", "KLINEID", Nothing))
-            CreateToolTip.SetToolTip(CanIDBaseToPC_Kernel, GetLangItem("ToolTip", "KLINEID", Nothing))
+            ToolTip1.SetToolTip(CanIDBaseToEcu_Kernel, GetLangItem("ToolTip", "KLINEID", Nothing))
+            ToolTip1.SetToolTip(CanIDBaseToPC_Kernel, GetLangItem("ToolTip", "KLINEID", Nothing))
         Else
             CANFRAMEFORMATLIST_KER.SelectedIndex = 0
         End If
@@ -568,7 +568,7 @@ Partial Friend Class frmDeviceEditor
             Me.BitRateKer.SelectedIndex = Me.BitRateKer.Items.Count - 1
         End If
 
-        LogEvent("caricamento - fine verifiche su parametri 2", False)
+        WriteLog("caricamento - fine verifiche su parametri 2", False)
 
         EF.UpdateNumber(27, -1)
 
@@ -583,14 +583,14 @@ Partial Friend Class frmDeviceEditor
             End If
             Elf = New ElfClass()
         End If
-        LogEvent("caricamento - fine caricamento elf", False)
+        WriteLog("caricamento - fine caricamento elf", False)
         Main_Carica_dati_init1_controlli()
 
-        LogEvent("caricamento - fine Main_Carica_dati_init1_controlli", False)
+        WriteLog("caricamento - fine Main_Carica_dati_init1_controlli", False)
 
         Main_carica_dati_init2(EF)
 
-        LogEvent("caricamento - fine Main_Carica_dati_init2", False)
+        WriteLog("caricamento - fine Main_Carica_dati_init2", False)
 
         ' The two byte-order boxes are always set opposite to each other, from MC_LSBMSB in row 0
         ' of Microchip.
@@ -614,28 +614,28 @@ Partial Friend Class frmDeviceEditor
         Carica_Canali_Dati()
         CaricamentoDatiCanali_3(EF)
         CaricamentoDatiCanali_3_interfaccia(EF)
-        LogEvent("caricamento - fine CaricamentoDatiCanali_3_interfaccia", False)
+        WriteLog("caricamento - fine CaricamentoDatiCanali_3_interfaccia", False)
         '''''''''''''''''''''''''Verifica struttura Memory Download ''''''''''''''''''''''''''''''''''''''
         VerificaStrutturaMemoryDownload()
 
-        LogEvent("caricamento - fine VerificaStrutturaMemoryDownload", False)
+        WriteLog("caricamento - fine VerificaStrutturaMemoryDownload", False)
         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
         verifica_Memory_DownloadMap()
         verifica_MemoryMap()
-        LogEvent("caricamento - fine VerificaMemoryMap", False)
+        WriteLog("caricamento - fine VerificaMemoryMap", False)
         VerificaTabModifFunz()
         VerificaTabDiagReset()
-        LogEvent("caricamento - fine VerificaStrutturaTabDiagReset", False)
+        WriteLog("caricamento - fine VerificaStrutturaTabDiagReset", False)
         'Verifica presenza di almeno un comando nella tabella load
         VerificaLoadTable(UseElf)
 
         'Controllo Minimi e Massimi
         ControlloMinimiMassimi()
-        LogEvent("caricamento - fine VerificaMinimiEMassimi", False)
+        WriteLog("caricamento - fine VerificaMinimiEMassimi", False)
 
         Carica_Dati_init3_Interfaccia(EF)
 
-        LogEvent("caricamento - fine Main_Carica_dati_init3_interfaccia", False)
+        WriteLog("caricamento - fine Main_Carica_dati_init3_interfaccia", False)
 
         CaricamentoCalibration4Dimension()
 
@@ -650,9 +650,9 @@ Partial Friend Class frmDeviceEditor
         'Caricamento table link
         CaricamentoLinkTable()
 
-        LogEvent("caricamento - fine CaricamentoDatiInfo", False)
+        WriteLog("caricamento - fine CaricamentoDatiInfo", False)
         '********************'
-        LogEvent("caricamento - dati caricati", False)
+        WriteLog("caricamento - dati caricati", False)
         '********************'
 
         GestioneTabControls()
@@ -676,7 +676,7 @@ Partial Friend Class frmDeviceEditor
         EF.Close()
         EF.Dispose()
 
-        LogEvent("caricamento - valuto validazione", False)
+        WriteLog("caricamento - valuto validazione", False)
 
         If UseElf = True Then
             ' Message 64 names the ELF file whenever both flags are on, even if that file is
@@ -698,7 +698,7 @@ Partial Friend Class frmDeviceEditor
                     risp = MsgBoxResult.Yes
                 End If
                 If risp = MsgBoxResult.Yes Then
-                    LogEvent("caricamento - validazione inizio", False)
+                    WriteLog("caricamento - validazione inizio", False)
                     Dim str As String
                     'Funzione Validazione'
                     str = Validating_newversion(ElfDate)
@@ -714,9 +714,9 @@ Partial Friend Class frmDeviceEditor
                     ' data as fixed.
                     Dim DeviceHasChanged As Boolean = DeviceDataSet.HasChanges Or HasPendingModifications()
                     If ValidazioneNecessaria = True Then
-                        LogEvent("caricamento - validazione 0", False)
+                        WriteLog("caricamento - validazione 0", False)
                         ValidationOk(str, False, False, "", False, True)
-                        LogEvent("caricamento - validazione 1", False)
+                        WriteLog("caricamento - validazione 1", False)
                     End If
                     ' Message 43 is shown only when validation itself introduced the changes.
                     If Not DeviceHasChanged And (DeviceDataSet.HasChanges Or HasPendingModifications()) Then
@@ -730,7 +730,7 @@ Partial Friend Class frmDeviceEditor
                         'abilita o meno la possibilita' di salvare il device
                         MakeSaveButtonsAvailable(False)
                     End If
-                    LogEvent("caricamento - validazione fine", False)
+                    WriteLog("caricamento - validazione fine", False)
                 Else
                     ' Declining turns automatic validation off for this session only. The stored
                     ' ELFData flag is untouched, which is why the two check boxes at the end can
@@ -804,7 +804,7 @@ Partial Friend Class frmDeviceEditor
         ' box during load does not run its CheckedChanged handler. The same ordering applies to
         ' TranslationDisabled.
         AddHandler AutomaticValidationIsEnabled.CheckedChanged, AddressOf AutomaticValidationIsEnabled_CheckedChanged
-        LogEvent("caricamento - fine form load", False)
+        WriteLog("caricamento - fine form load", False)
     End Sub
 
 End Class

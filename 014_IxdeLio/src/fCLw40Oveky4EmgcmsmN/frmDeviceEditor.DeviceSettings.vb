@@ -1,0 +1,51 @@
+Imports TalvaLor
+Imports DorroLio
+
+Namespace fCLw40Oveky4EmgcmsmN
+''' <summary>
+''' The device's communication settings as the suite reads them (DeviceMapClass, through
+''' DeviceProperties.Get_Properties_ByDeviceName on the device's data set, kept under DeviceKey), and its
+''' four base CAN identifiers (row 0 of table CAN_Id), which the window's boxes edit.
+''' </summary>
+Partial Friend Class frmDeviceEditor
+
+    ''' <summary>The four base CAN identifiers: VIRT1 PC to ECU and VIRT3 ECU to PC of the application, VIRT2 and VIRT4 of the kernel.</summary>
+    Public Enum CanBaseIdKind
+        VIRT1
+        VIRT2
+        VIRT3
+        VIRT4
+    End Enum
+
+    Private Shared ReadOnly CanIdColumns As String() = {"ToEcu_App_CAN_Id", "ToEcu_Kernel_CAN_Id", "App_CAN_Id", "Kernel_CAN_Id"}
+
+    ''' <summary>A base CAN identifier as the device file writes it (e.g. 0x7E0); setting it marks the device changed.</summary>
+    Public Property CanbaseECTIDEFI(ByVal ds As DataSet, ByVal kind As CanBaseIdKind) As String
+        Get
+            Return CalneZa.StringModule.StringaNonNull(ds.Tables("CAN_Id").Rows(0), CanIdColumns(kind)).Trim
+        End Get
+        Set(ByVal value As String)
+            Dim row As DataRow = ds.Tables("CAN_Id").Rows(0)
+            If CStr(row(CanIdColumns(kind))) = value Then Exit Property
+            row(CanIdColumns(kind)) = value
+            SetChangedflag(True)
+        End Set
+    End Property
+
+    ''' <summary>The settings held for the device's key, made by CaricaDeviceSettings.</summary>
+    Private ECTCommObj As New SyneBex("", False)
+    Private DeviceKey As String = ""
+
+    Private ReadOnly Property DeviceSettingsList As Dictionary(Of String, CalneZa.DeviceMapClass)
+        Get
+            Return ECTCommObj.DevIDVAR
+        End Get
+    End Property
+
+    ''' <summary>The settings read again from the data set; modified tells whether reading them added missing settings to it.</summary>
+    Public Sub CaricaDeviceSettings(ByRef modified As Boolean)
+        DeviceProperties.Get_Properties_ByDeviceName(SharedVars.ECTDevicesXMLClassObj, ECTCommObj, New List(Of String), False, modified, False, False, DeviceDataSet, False, DeviceFileName, DeviceKey)
+    End Sub
+
+End Class
+End Namespace
