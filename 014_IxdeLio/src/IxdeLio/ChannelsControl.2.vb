@@ -363,14 +363,14 @@ Partial Public Class ChannelsControl
 
     Private Sub ChannelsNavigator_AddNewItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ChannelsNavigator_AddNewItem.Click
 
-        AddnewCanaliCode()
+        AggiungiCanaliAlle()
 
 
     End Sub
 
     Private Sub ChannelsNavigator_DeleteItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ChannelsNavigator_DeleteItem.Click
 
-        SD10s_CHANNELS_Delete()
+        DeleteRowFromChannels()
 
     End Sub
 

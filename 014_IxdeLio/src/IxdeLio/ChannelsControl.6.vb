@@ -28,18 +28,18 @@ Partial Public Class ChannelsControl
 
                 If e <> DeviceDataSet.Tables("Channels").Rows.Count - 1 Then
 
-                    ChannelsNavigator.ChannelsNavigator_DeleteItem.Enabled = False
+                    ChannelsNavigator_DeleteItem.Enabled = False
 
                 Else
 
-                    ChannelsNavigator.ChannelsNavigator_DeleteItem.Enabled = True
+                    ChannelsNavigator_DeleteItem.Enabled = True
 
                 End If
             Else
-                ChannelsNavigator.ChannelsNavigator_DeleteItem.Enabled = True
+                ChannelsNavigator_DeleteItem.Enabled = True
             End If
         Else
-            ChannelsNavigator.ChannelsNavigator_DeleteItem.Enabled = False
+            ChannelsNavigator_DeleteItem.Enabled = False
         End If
 
     End Sub
@@ -49,7 +49,7 @@ Partial Public Class ChannelsControl
 
         DB.GetDBO.ModificheNonConfermate = True
 
-        DisabilitaModifiche(ChannelsNavigator.CHANNELS_ALL)
+        DisabilitaModifiche(CHANNELS_ALL)
 
         Dim linedacopiare As Integer
         Dim linedacopiare2 As Integer
@@ -61,7 +61,7 @@ Partial Public Class ChannelsControl
         ' and Cancel clears the pending-edit flag and leaves.
         Do
             InputStringsToPass = New String() {}
-            InputValue = InputBox_Common(MessagesDatabase, SharedVars.Extern_LinguaSel, DeviceEditorMessages, 1, InputStringsToPass, "1", "0123456789", IsCanceled, False)
+            InputValue = Filtered_Gestione_InputBox(SharedVars, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 1, InputStringsToPass, "1", "0123456789", IsCanceled, False)
             If IsCanceled Then
                 DB.GetDBO.ModificheNonConfermate = False
                 Return
@@ -85,9 +85,9 @@ Partial Public Class ChannelsControl
         ' New rows are selected only if the table already had channels before this call.
         If DeviceDataSet.Tables("Channels").Rows.Count - Val(InputValue) > 0 Then
 
-            ChannelsNavigator.CHANNELS_ALL.ClearSelection()
+            CHANNELS_ALL.ClearSelection()
             For i As Integer = linedacopiare To linedacopiare2
-                ChannelsNavigator.CHANNELS_ALL.Rows(i).Cells(ChannelsNavigator.CHANNELS_ALL.FirstDisplayedScrollingColumnIndex).Selected = True
+                CHANNELS_ALL.Rows(i).Cells(CHANNELS_ALL.FirstDisplayedScrollingColumnIndex).Selected = True
             Next
             AggiornaSelezioneCanali()
 
@@ -102,13 +102,13 @@ Partial Public Class ChannelsControl
         ' With unconfirmed channel changes the grid is filled again after the record update.
         If DB.GetDBO.CanaliCambiatiNonConfermati Then RiempiDataGridCanali()
 
-        CorreggiRappresentazioneVerticalScrollBarDataGridView(ChannelsNavigator.CHANNELS_ALL)
+        CorreggiRappresentazioneVerticalScrollBarDataGridView(CHANNELS_ALL)
         ' Moves to the last channel, which is the last added one; the scrollbar fix runs before
         ' and after the move.
         If DeviceDataSet.Tables("Channels").Rows.Count > 0 Then MoveToRecordDB(DeviceDataSet.Tables("Channels").Rows.Count - 1, False)
-        CorreggiRappresentazioneVerticalScrollBarDataGridView(ChannelsNavigator.CHANNELS_ALL)
+        CorreggiRappresentazioneVerticalScrollBarDataGridView(CHANNELS_ALL)
 
-        PulsanteAbilitazionePulsantiCanale(GetCurrentChannelRowIndexBase0(ChannelsNavigator.CHANNELS_ALL))
+        PulsanteAbilitazionePulsantiCanale(GetCurrentChannelRowIndexBase0(CHANNELS_ALL))
 
         ChannelsNavigator.Visible = True
 
@@ -127,7 +127,7 @@ Partial Public Class ChannelsControl
 
                 ' Outside the unconfirmed-changes mode only the last channel may be deleted; any
                 ' other row shows message 29 and returns before the edit flag is set.
-                If ChannelsNavigator.IndiceRecordCanaleCorrenteBase0 <> DeviceDataSet.Tables("Channels").Rows.Count - 1 Then
+                If IndiceRecordCanaleCorrenteBase0 <> DeviceDataSet.Tables("Channels").Rows.Count - 1 Then
 
                     Dim MessageStrings() As String = {""}
                     Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 29, MessageStrings)
@@ -140,13 +140,13 @@ Partial Public Class ChannelsControl
 
             DB.GetDBO.ModificheNonConfermate = True
 
-            DisabilitaModifiche(ChannelsNavigator.CHANNELS_ALL)
+            DisabilitaModifiche(CHANNELS_ALL)
 
             'CANALE CORRENTE 
-            Dim RowNumberInGrid As Integer = ChannelsNavigator.IndiceRecordCanaleCorrenteBase0
+            Dim RowNumberInGrid As Integer = IndiceRecordCanaleCorrenteBase0
 
             If Not DB.GetDBO.CanaliCambiatiNonConfermati Then
-                ChannelsFunctions.DeleteChannel(ChannelsNavigator.IndiceRecordCanaleCorrenteBase0)
+                ChannelsFunctions.DeleteChannel(IndiceRecordCanaleCorrenteBase0)
             Else
                 Dim InputStringsToPass() As String = {""}
                 Dim LocalInputValue As String = ""
@@ -154,12 +154,12 @@ Partial Public Class ChannelsControl
                 Dim lista As New List(Of Integer)
 
                 ' Several selected cells can share a row, so each row index is kept once.
-                For i As Integer = 0 To ChannelsNavigator.CHANNELS_ALL.SelectedCells.Count - 1
-                    If Not lista.Contains(ChannelsNavigator.CHANNELS_ALL.SelectedCells(i).RowIndex) Then
+                For i As Integer = 0 To CHANNELS_ALL.SelectedCells.Count - 1
+                    If Not lista.Contains(CHANNELS_ALL.SelectedCells(i).RowIndex) Then
 
-                        Dim rowIndex As Integer = ChannelsNavigator.CHANNELS_ALL.SelectedCells(i).RowIndex
+                        Dim rowIndex As Integer = CHANNELS_ALL.SelectedCells(i).RowIndex
                         lista.Add(rowIndex)
-                        Dim dr As DataRow = CType(ChannelsNavigator.CHANNELS_ALL.Rows(rowIndex).DataBoundItem, DataRowView).Row
+                        Dim dr As DataRow = CType(CHANNELS_ALL.Rows(rowIndex).DataBoundItem, DataRowView).Row
                         If dr.Table.Columns.Contains("Tabadr") Then
                             LocalInputValue &= vbCrLf & "[" & CType(dr.Item("TabAdr"), String) & "] "
 
@@ -187,7 +187,7 @@ Partial Public Class ChannelsControl
 
 
                         If Not DeviceDataSet.Tables("Channels").Rows(value).RowState = DataRowState.Deleted Then
-                            Dim row As DataRow = CType(ChannelsNavigator.CHANNELS_ALL.Rows(value).DataBoundItem, DataRowView).Row
+                            Dim row As DataRow = CType(CHANNELS_ALL.Rows(value).DataBoundItem, DataRowView).Row
                             row.Delete()
 
                         End If
@@ -253,7 +253,7 @@ Partial Public Class ChannelsControl
             If DB.GetDBO.CanaliCambiatiNonConfermati Then ChannelsSync.AggiornaVisualizzazione()
 
 
-            CorreggiRappresentazioneVerticalScrollBarDataGridView(ChannelsNavigator.CHANNELS_ALL)
+            CorreggiRappresentazioneVerticalScrollBarDataGridView(CHANNELS_ALL)
 
             ' Keeps the same position if it still exists, otherwise the last channel; an empty
             ' table moves nowhere.
@@ -269,10 +269,10 @@ Partial Public Class ChannelsControl
             End If
 
             ChannelsNavigator.Visible = True
-            CorreggiSelezioneVerticalScrollBarDataGridView(ChannelsNavigator.CHANNELS_ALL)
-            CorreggiRappresentazioneVerticalScrollBarDataGridView(ChannelsNavigator.CHANNELS_ALL)
+            CorreggiSelezioneVerticalScrollBarDataGridView(CHANNELS_ALL)
+            CorreggiRappresentazioneVerticalScrollBarDataGridView(CHANNELS_ALL)
 
-            PulsanteAbilitazionePulsantiCanale(GetCurrentChannelRowIndexBase0(ChannelsNavigator.CHANNELS_ALL))
+            PulsanteAbilitazionePulsantiCanale(GetCurrentChannelRowIndexBase0(CHANNELS_ALL))
 
         End If
 

@@ -47,7 +47,7 @@ Partial Public Class ChannelsControl
         RicercatoEvents.Set_Tool_On_RICERCATO(Me)
 
         'Inizializzzioni varii textbox e combobox
-        Carico_lingua_form(dllLanguagesDataSet, StringaLingua, Me, "frmDeviceEditor", True)
+        Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, "frmDeviceEditor", True)
 
         ' Cleared before filling, so that a second instance of this control does not append
         ' duplicate entries to the list.
@@ -59,7 +59,7 @@ Partial Public Class ChannelsControl
 
         ' Keys are built as LISTDTYPE0, LISTDTYPE1 and so on. CStr adds no leading space, so Trim
         ' only guards the format. The loop depends on this call setting Trovato.
-        sItem = GetMenuItem(dllLanguagesDataSet, "frmDeviceEditor", StringaLingua, "LISTDTYPE" & CStr(nItem).Trim, "", Nothing, Trovato)
+        sItem = GetMenuItem(SharedVars.ApplicationMenu, "frmDeviceEditor", SharedVars.Extern_LinguaSel, "LISTDTYPE" & CStr(nItem).Trim, "", Nothing, Trovato)
 
         ' The list ends at the first missing index. If LISTDTYPE3 is absent, LISTDTYPE4 and later
         ' are never read. If LISTDTYPE0 is absent, the list stays empty.
@@ -69,7 +69,7 @@ Partial Public Class ChannelsControl
 
             nItem += 1
 
-            sItem = GetMenuItem(dllLanguagesDataSet, "frmDeviceEditor", StringaLingua, "LISTDTYPE" & CStr(nItem).Trim, "", Nothing, Trovato)
+            sItem = GetMenuItem(SharedVars.ApplicationMenu, "frmDeviceEditor", SharedVars.Extern_LinguaSel, "LISTDTYPE" & CStr(nItem).Trim, "", Nothing, Trovato)
         Loop
 
         ResetRicercato()
@@ -78,7 +78,7 @@ Partial Public Class ChannelsControl
 
         nItem = 0
 
-        sItem = GetMenuItem(dllLanguagesDataSet, "frmDeviceEditor", StringaLingua, "LISTPER" & CStr(nItem).Trim, "", Nothing, Trovato)
+        sItem = GetMenuItem(SharedVars.ApplicationMenu, "frmDeviceEditor", SharedVars.Extern_LinguaSel, "LISTPER" & CStr(nItem).Trim, "", Nothing, Trovato)
 
         Do While Trovato
 
@@ -86,19 +86,19 @@ Partial Public Class ChannelsControl
 
             nItem += 1
 
-            sItem = GetMenuItem(dllLanguagesDataSet, "frmDeviceEditor", StringaLingua, "LISTPER" & CStr(nItem).Trim, "", Nothing, Trovato)
+            sItem = GetMenuItem(SharedVars.ApplicationMenu, "frmDeviceEditor", SharedVars.Extern_LinguaSel, "LISTPER" & CStr(nItem).Trim, "", Nothing, Trovato)
         Loop
 
         ' This entry is added after the loop, so it is always last, even when no LISTPER key
         ' exists. The literal False discards the found flag, so it is appended whether or not the
         ' key is present.
-        NByte_Channel_Preload.Add(GetMenuItem(dllLanguagesDataSet, "frmDeviceEditor", StringaLingua, "UNDEFINED_VALUE", "", Nothing, False))
+        NByte_Channel_Preload.Add(GetMenuItem(SharedVars.ApplicationMenu, "frmDeviceEditor", SharedVars.Extern_LinguaSel, "UNDEFINED_VALUE", "", Nothing, False))
 
         ListaCorrezioniBase0.Clear()
 
         nItem = 0
 
-        sItem = GetMenuItem(dllLanguagesDataSet, "frmDeviceEditor", StringaLingua, "LISTCORRTDTB" & CStr(nItem).Trim, "", Nothing, Trovato)
+        sItem = GetMenuItem(SharedVars.ApplicationMenu, "frmDeviceEditor", SharedVars.Extern_LinguaSel, "LISTCORRTDTB" & CStr(nItem).Trim, "", Nothing, Trovato)
 
         Do While Trovato
 
@@ -106,7 +106,7 @@ Partial Public Class ChannelsControl
 
             nItem += 1
 
-            sItem = GetMenuItem(dllLanguagesDataSet, "frmDeviceEditor", StringaLingua, "LISTCORRTDTB" & CStr(nItem).Trim, "", Nothing, Trovato)
+            sItem = GetMenuItem(SharedVars.ApplicationMenu, "frmDeviceEditor", SharedVars.Extern_LinguaSel, "LISTCORRTDTB" & CStr(nItem).Trim, "", Nothing, Trovato)
         Loop
 
         ChannelsNavigator_DeleteItem.ToolTipText = GetLangItem("frmDeviceEditor", "BUTTON_COMMON_DELETE", Nothing)
@@ -148,8 +148,8 @@ Partial Public Class ChannelsControl
         With NamesGroupItemsDictionary
             ' Str puts a leading space before a non-negative number, so Trim is required. For
             ' example, language 2 gives "VarNameL2", not "VarNameL 2".
-            .Add(15, New propertyItem("VarNameL" & Trim(Str(CurrentLanguage_Channel)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TEXT))
-            .Add(16, New propertyItem("DescL" & Trim(Str(CurrentLanguage_Channel)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TEXT))
+            .Add(15, New propertyItem("VarNameL" & Trim(Str(SharedVars.extern_Selected_Language)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TEXT))
+            .Add(16, New propertyItem("DescL" & Trim(Str(SharedVars.extern_Selected_Language)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TEXT))
             .Add(17, New propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), Types.PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, String.Empty, Nothing, Asap3Abilitato, Asap3Abilitato))
             NewGroups.Add(1, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NAMESPROPERTYGROUP", Nothing), NamesGroupItemsDictionary))
         End With

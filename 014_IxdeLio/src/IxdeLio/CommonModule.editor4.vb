@@ -60,5 +60,11 @@ Partial Module CommonModule
         Return String.Join("_", parti)
     End Function
 
+    ''' <summary>The grid scrolled to its current row when that row is out of sight.</summary>
+    Public Sub CorreggiSelezioneVerticalScrollBarDataGridView(ByVal griglia As DataGridView)
+        If griglia.CurrentRow Is Nothing OrElse griglia.CurrentRow.Displayed Then Exit Sub
+        griglia.FirstDisplayedScrollingRowIndex = griglia.CurrentRow.Index
+    End Sub
+
 End Module
 End Namespace

@@ -19,7 +19,7 @@ Public Class FormulasControl
         Dim fld As String
         ' Message 22 prompts for the new name, starting from the current ID. A cancel, an error or
         ' an empty result changes nothing.
-        fld = FixString(FILE_LINGUA, SECTIONFORM, LINGUA_CORRENTE, 22, {}, FORMULA_ID.Text, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_-", er, False).ToUpper
+        fld = Filtered_Gestione_InputBox(SharedVars, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 22, {}, FORMULA_ID.Text, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_-", er, False).ToUpper
         If er Then Exit Sub
         If fld = "" Then Exit Sub
         ValidaNuovoNomeFormula(fld)
@@ -332,7 +332,7 @@ Public Class FormulasControl
         Do
             Dim msg(-1) As String
             ' Names are limited to letters, digits, "_" and "-", then upper-cased.
-            nome_Formula = FixString(FILE_LINGUA, SECTIONFORM, LINGUA_CORRENTE, 24, msg, nome_Formula, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_-", er2, False).ToUpper
+            nome_Formula = Filtered_Gestione_InputBox(SharedVars, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 24, msg, nome_Formula, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_-", er2, False).ToUpper
             If er2 Then Exit Sub
             If nome_Formula = "" Then Exit Sub
             Dim filtro_ric As String = "ID='" & nome_Formula & "'"
@@ -632,7 +632,7 @@ Public Class FormulasControl
         RICERCATO_Formula.ToolTipText = TXT27
 
         InitTXT23(Me)
-        Carico_lingua_form(FILE_LINGUA, LINGUA_CORRENTE, Me, "frmDeviceEditor", True)
+        Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, "frmDeviceEditor", True)
 
         Formula_Help.Text = GetLangItem("ToolTip", "CALIBRATIONBASEDSCALING", New String() {})
         ' Add any initialization after the InitializeComponent() call.

@@ -531,16 +531,16 @@ Public Class GroupsControl
 
         ' Language columns are named VarNameL plus the language index. Trim removes the leading
         ' space Str puts before positive numbers, so Str(1) yields "VarNameL1".
-        If GROUP_DATAGRID.Columns.Contains(testo & Trim(Str(LinguaInUso))) Then
+        If GROUP_DATAGRID.Columns.Contains(testo & Trim(Str(SharedVars.extern_Selected_Language))) Then
 
 
-            c = GROUP_DATAGRID.Columns(testo & Trim(Str(LinguaInUso)))
+            c = GROUP_DATAGRID.Columns(testo & Trim(Str(SharedVars.extern_Selected_Language)))
             ' In expert mode only the current language column is shown, and its header has no
             ' language suffix.
             If AbilitaEsperto Then
                 c.HeaderText = testo2
             Else
-                c.HeaderText = testo2 & " (" & ComboLingua(LinguaInUso) & ")"
+                c.HeaderText = testo2 & " (" & SharedVars.LanguageNames(SharedVars.extern_Selected_Language) & ")"
 
             End If
 
@@ -549,18 +549,18 @@ Public Class GroupsControl
             ' conta is raised before use, so language columns take display positions from 1. With
             ' LinguaInUso = 1 and three languages, L1 is at 1, L0 at 2 and L2 at 3.
             c.DisplayIndex = conta
-            Call AdattaDimensioni(GROUP_DATAGRID.Columns(testo & Trim(Str(LinguaInUso))), c)
+            Call AdattaDimensioni(GROUP_DATAGRID.Columns(testo & Trim(Str(SharedVars.extern_Selected_Language))), c)
 
         End If
         Dim I As Integer
 
-        For I = 0 To UBound(ComboLingua)
-            If I = LinguaInUso Then
+        For I = 0 To UBound(SharedVars.LanguageNames)
+            If I = SharedVars.extern_Selected_Language Then
 
             ElseIf GROUP_DATAGRID.Columns.Contains(testo & Trim(Str(I))) Then
                 c = GROUP_DATAGRID.Columns(testo & Trim(Str(I)))
 
-                c.HeaderText = testo2 & " (" & ComboLingua(I) & ")"
+                c.HeaderText = testo2 & " (" & SharedVars.LanguageNames(I) & ")"
                 c.Visible = Not (AbilitaEsperto)
                 conta = conta + 1
                 c.DisplayIndex = conta

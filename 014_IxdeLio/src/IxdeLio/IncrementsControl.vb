@@ -10,7 +10,7 @@ Public Class IncrementsControl
         AddHandler RICERCATO_Increment.Control.PreviewKeyDown, AddressOf RicercaPreviewKeyDown
         RICERCATO_Increment.ToolTipText = TooltipRicerca
         ImpostaStileControlli(Me)
-        Carico_lingua_form(DbLingue, LinguaCorrente, Me, "frmDeviceEditor", True)
+        Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, "frmDeviceEditor", True)
         IncrementsNavigator.Visible = True
         ' Set after Carico_lingua_form, so these texts are the ones that remain on the buttons.
         Increments_Navigator_Aggiungi.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_ADD", Nothing)
@@ -50,7 +50,7 @@ Public Class IncrementsControl
         ' without adding the row, so the table is unchanged.
         While (1)
             Dim parametri(-1) As String
-            IDIncrement = InputBox_UC(DbLingue, TabellaMessaggi, LinguaCorrente, 12, parametri, nuovoID, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_-", bAnnulla, False).ToUpper
+            IDIncrement = Filtered_Gestione_InputBox(SharedVars, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 12, parametri, nuovoID, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_-", bAnnulla, False).ToUpper
             If bAnnulla Then Exit Sub
 
             If IDIncrement = "" Then Exit Sub
@@ -132,7 +132,7 @@ Public Class IncrementsControl
         Dim append_Table(-1) As String
         Dim bAnnulla As Boolean
 
-        Dim IDIncrement As String = InputBox_UC(DbLingue, TabellaMessaggi, LinguaCorrente, 22, append_Table, INCREMENT_ID.Text, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_-", bAnnulla, False).ToUpper
+        Dim IDIncrement As String = Filtered_Gestione_InputBox(SharedVars, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 22, append_Table, INCREMENT_ID.Text, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_-", bAnnulla, False).ToUpper
 
         If bAnnulla Then Exit Sub
         If IDIncrement = "" Then Exit Sub

@@ -270,7 +270,7 @@ Partial Public Class ScalingsControl
                 Dim badChars() As String = {}
                 ' Keys are limited to 12 characters from the listed set and are stored
                 ' upper-cased. The proposal is the ID derived from the edited values.
-                inputKey = InputStringBox(CondIdTexts.CondIdTitle, CondIdTexts.CondIdPrompt, GeneralTexts.KeyLabel, 12, badChars, id, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_-", err, False).ToUpper
+                inputKey = Filtered_Gestione_InputBox(SharedVars, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 12, badChars, id, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_-", err, False).ToUpper
                 If err Then Exit Sub
                 If inputKey = "" Then
                     Exit Sub
@@ -375,7 +375,7 @@ Partial Public Class ScalingsControl
         Dim checkCancelled As Boolean
         ' Renaming allows up to 22 characters, unlike the 12 allowed when adding. The answer is
         ' upper-cased before validation.
-        Dim CondId_answer As String = InputStringBox(CondIdTexts.CondIdTitle, CondIdTexts.CondIdPrompt, GeneralTexts.KeyLabel, 22, AllowedChars, SCALING_ID.Text, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_-", checkCancelled, False).ToUpper
+        Dim CondId_answer As String = Filtered_Gestione_InputBox(SharedVars, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 22, AllowedChars, SCALING_ID.Text, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_-", checkCancelled, False).ToUpper
 
         If checkCancelled Then Exit Sub
         ' A cancelled prompt or an empty answer leaves the name unchanged.

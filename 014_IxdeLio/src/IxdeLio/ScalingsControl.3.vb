@@ -210,7 +210,7 @@ sender As Object, e As KeyEventArgs
                 If CStr(rowsLIMITS(IL)("CalibrationTypeID")) = CommonModule.CurrentCalibrationTypeID Then
                     ' Str puts a leading space before a non-negative number, so Trim is needed to
                     ' build column names such as "DescL3" from the language index.
-                    GetScalingsControl().LimitTypeList.Items.Add(Trim(CStr(rowsLIMITS(IL)("Type"))) & " -> " & CStr(rowsLIMITS(IL)("DescL" & Trim(Str(Variabili.IndexLingua)))))
+                    GetScalingsControl().LimitTypeList.Items.Add(Trim(CStr(rowsLIMITS(IL)("Type"))) & " -> " & CStr(rowsLIMITS(IL)("DescL" & Trim(Str(SharedVars.extern_Selected_Language)))))
                 End If
             Next
         End If

@@ -89,19 +89,6 @@ Partial Module CommonModule
         Return False
     End Function
 
-    ''' <summary>
-    ''' Asks for a name: only the characters of caratteriAmmessi are kept, at most lunghezzaMassima of them;
-    ''' annullato is set when the answer is empty (Cancel).
-    ''' </summary>
-    Public Function InputStringBox(ByVal titolo As String, ByVal messaggio As String, ByVal etichetta As String, ByVal lunghezzaMassima As Integer, ByVal caratteriEsclusi() As String, ByVal predefinito As String, ByVal caratteriAmmessi As String, ByRef annullato As Boolean, ByVal ammettiVuoto As Boolean) As String
-        Dim risposta As String = Microsoft.VisualBasic.Interaction.InputBox(messaggio & vbCrLf & etichetta, titolo, predefinito)
-        Dim pulita As New System.Text.StringBuilder
-        For Each c As Char In risposta
-            If caratteriAmmessi.IndexOf(c) >= 0 AndAlso Array.IndexOf(caratteriEsclusi, CStr(c)) < 0 AndAlso pulita.Length < lunghezzaMassima Then pulita.Append(c)
-        Next
-        annullato = risposta = "" AndAlso Not ammettiVuoto
-        Return pulita.ToString
-    End Function
 
     ''' <summary>The code in front of " -> " of the item chosen in a list (0 when none).</summary>
     Public Sub LeggiValoreLista(ByVal lista As ComboBox, ByRef codice As Integer)

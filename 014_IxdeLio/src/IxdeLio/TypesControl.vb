@@ -16,7 +16,7 @@ Public Class TypesControl
         InitializeComponent()
 
         InizializzaControllo(Me)
-        EvneZa.Carico_lingua_form(FORM_NAME_DEV_EDITOR, gLanguageTable, Me, "frmDeviceEditor", True)
+        EvneZa.Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, "frmDeviceEditor", True)
         TypesNavigator.Visible = True ' non cancellare
         ' These toolbar texts are set after the form language is loaded, so these translations are
         ' the ones that stay.
@@ -63,7 +63,7 @@ Public Class TypesControl
         Do
             Do
                 Dim Items(-1) As String
-                CalibrationTypeNewId = InputBox_Personal(FORM_NAME_DEV_EDITOR, SEZIONE_DEV_EDITOR, gLanguageTable, 4, Items, CalibrationTypeOldId, "", Annullato, False)
+                CalibrationTypeNewId = Filtered_Gestione_InputBox(SharedVars, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 4, Items, CalibrationTypeOldId, "", Annullato, False)
 
                 If Annullato Then
                     Exit Sub
@@ -248,7 +248,7 @@ Public Class TypesControl
             ' professional and the advanced versions are enabled.
             If VisibilitaVersioneProfessionale And VisibilitaVersioneAvanzata Then
                 BackGroundColorFor_TYPE_VARIABLE_NAME = Color.White
-                ToolTip1.SetToolTip(TYPE_VARIABLENAME, Gestione_ToolTip(FORM_NAME_DEV_EDITOR, SEZIONE_DEV_EDITOR, gLanguageTable, "XA_TOOLTIP", Nothing))
+                ToolTip1.SetToolTip(TYPE_VARIABLENAME, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP", Nothing))
             Else
                 BackGroundColorFor_TYPE_VARIABLE_NAME = SystemColors.Control
                 ToolTip1.SetToolTip(TYPE_VARIABLENAME, "")
@@ -309,7 +309,7 @@ Public Class TypesControl
             If SalvaFile(M0File1, nomefile, TraduciTestoAlternativo("SAVE_MIXEDDES_TITLE", "STANDARD_SAVE"), "", extention, Filtro, "", False) Then
                 If File.Exists(nomefile) Then
                     Dim messaggio() As String = {vbCrLf & nomefile}
-                    Select Case MsgBox_Personal(FORM_NAME_DEV_EDITOR, SEZIONE_DEV_EDITOR, gLanguageTable, MsgBoxStyle.YesNoCancel, 25, messaggio)
+                    Select Case Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNoCancel, 25, messaggio)
                         Case MsgBoxResult.Yes
                             Exit Do
                         Case MsgBoxResult.Cancel
@@ -337,7 +337,7 @@ Public Class TypesControl
     Public Function CambiaVariabileInizio() As Boolean
         Dim StringaVariabile As String = ""
         Dim mFrm As New FrmListaStringhePlain
-        EvneZa.Carico_lingua_form(FORM_NAME_DEV_EDITOR, gLanguageTable, mFrm, "frmListaStringhePlain", True)
+        EvneZa.Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, mFrm, "frmListaStringhePlain", True)
         mFrm.InizializzaRicerca(GetLangItem("frmListaStringhePlain", "SearchText", Nothing))
         mFrm.Text = GetLangItem("frmDeviceEditor", "LISTTITLE_SYMBOL_ID", Nothing)
 
@@ -500,7 +500,7 @@ Public Class TypesControl
     ''' </summary>
     Public Sub AggiornaTooltip()
         If VisibilitaVersioneProfessionale Then
-            ToolTip1.SetToolTip(TextSelectorAddress, Gestione_ToolTip(FORM_NAME_DEV_EDITOR, SEZIONE_DEV_EDITOR, gLanguageTable, "VALUE", Nothing))
+            ToolTip1.SetToolTip(TextSelectorAddress, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "VALUE", Nothing))
         Else
             ToolTip1.SetToolTip(TextSelectorAddress, "")
         End If

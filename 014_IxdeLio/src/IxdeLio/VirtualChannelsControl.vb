@@ -33,7 +33,7 @@ Public Class VirtualChannelsControl
         INIT_CONTEXT_MENUS(Me)
 
         'Carico le risorse che devono essere caricate al momento della creazione
-        EvneZa.Carico_lingua_form(LINGUA_PUBLIC_DLL, ID_LINGUA_IN_USO, Me, "frmDeviceEditor", True)
+        EvneZa.Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, "frmDeviceEditor", True)
 
         ' Navigator tool tips.
         Me.VirtualChannelsNavigator_DeleteItem.ToolTipText = GetLangItem("frmDeviceEditor", "BUTTON_COMMON_DELETE", Nothing)
@@ -56,8 +56,8 @@ Public Class VirtualChannelsControl
         Dim NamesPropertyItemsDictionary As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
         ' The localized name and description items are bound to the columns of the current field
         ' language, the same suffix the search builds.
-        NamesPropertyItemsDictionary.Add(15, New ValnoTix.Types.propertyItem("VarNameL" & Trim(Str(INDICE_LINGUA_CAMPI)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        NamesPropertyItemsDictionary.Add(16, New ValnoTix.Types.propertyItem("DescL" & Trim(Str(INDICE_LINGUA_CAMPI)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        NamesPropertyItemsDictionary.Add(15, New ValnoTix.Types.propertyItem("VarNameL" & Trim(Str(SharedVars.extern_Selected_Language)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        NamesPropertyItemsDictionary.Add(16, New ValnoTix.Types.propertyItem("DescL" & Trim(Str(SharedVars.extern_Selected_Language)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
         NamesPropertyItemsDictionary.Add(17, New ValnoTix.Types.propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, "", Nothing, True, MY_ENABLE_ASAP3, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
 
         MainPropertyGroupsDictionary.Add(1, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NAMESPROPERTYGROUP", Nothing), NamesPropertyItemsDictionary, True, True))
@@ -422,8 +422,8 @@ Public Class VirtualChannelsControl
                 ' The name and description columns depend on the field language, so they are built
                 ' here. For example, INDICE_LINGUA_CAMPI = 2 gives "VarNameL2" and "DescL2",
                 ' because Str(2) is " 2" and Trim removes the leading space.
-                IDcanale = "VarNameL" & Trim(Str(INDICE_LINGUA_CAMPI))
-                Desccanale = "DescL" & Trim(Str(INDICE_LINGUA_CAMPI))
+                IDcanale = "VarNameL" & Trim(Str(SharedVars.extern_Selected_Language))
+                Desccanale = "DescL" & Trim(Str(SharedVars.extern_Selected_Language))
 
                 ' The field values are upper-cased before each Like test to match this upper-cased
                 ' pattern. A row matches if its ID, its localized name or its localized
@@ -1132,7 +1132,7 @@ Public Class VirtualChannelsControl
             parametri = New String() {}
             ' Only digits are accepted. An empty answer gives Val = 0, so the prompt repeats, and
             ' cancelling leaves the table unchanged.
-            risposta = INPUT_LINGUA(LINGUA_PUBLIC_DLL, GRUPPO_DI_APP_DEVEDITOR, ID_LINGUA_IN_USO, 1, parametri, "1", "0123456789", annullato, False)
+            risposta = Filtered_Gestione_InputBox(SharedVars, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 1, parametri, "1", "0123456789", annullato, False)
             If annullato Then
                 OPERAZIONE_IN_CORSO = False
                 Exit Sub
@@ -1315,7 +1315,7 @@ Public Class VirtualChannelsControl
 
         OPERAZIONE_IN_CORSO = True
         frm = New FrmListaOggettiDaEreditare()
-        EvneZa.Carico_lingua_form(LINGUA_PUBLIC_DLL, ID_LINGUA_IN_USO, frm, "frmListaStringhePlain", True)
+        EvneZa.Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, frm, "frmListaStringhePlain", True)
         frm.Text = GetLangItem("frmDeviceEditor", "LISTTITLE_SOURCE", Nothing)
 
         frm.My_FieldList = New DataTable()

@@ -1,0 +1,127 @@
+Imports CalneZa.StringModule
+
+Namespace IxdeLio
+''' <summary>The device's channel edits not yet confirmed, which the channels panel tests before it adds or deletes.</summary>
+Module DB
+
+    Public Class StatoModifiche
+        ''' <summary>Set while an add or delete runs.</summary>
+        Public ModificheNonConfermate As Boolean
+        ''' <summary>Channels may be deleted anywhere in the list (else only the last one).</summary>
+        Public CanaliCambiatiNonConfermati As Boolean
+    End Class
+
+    Private ReadOnly Stato As New StatoModifiche
+
+    Public Function GetDBO() As StatoModifiche
+        Return Stato
+    End Function
+
+End Module
+
+''' <summary>Rows of the device's Channels table.</summary>
+Module ChannelsFunctions
+
+    ''' <summary>A channel appended to the table with the values given (each column the table has); gives its index.</summary>
+    Public Function NewRowChannels(ByVal tabella As DataTable, ByVal factoryName As String, ByVal address As String, ByVal varName As String, ByVal descrizione As String, ByVal unit As String,
+                                   ByVal type As Integer, ByVal nByte As Integer, ByVal scalingID As String, ByVal format As String, ByVal min As Double, ByVal valoreDefault As Double,
+                                   ByVal groupID As String, ByVal minGraph As Double, ByVal max As Double, ByVal signed As Boolean, ByVal elfVarType As Integer, ByVal exportable As Boolean,
+                                   ByVal note As String, ByVal ramFactory As Boolean, ByVal logger As Boolean, ByVal asap3 As Boolean, ByVal validato As Boolean) As Integer
+        Dim riga As DataRow = tabella.NewRow
+        Dim valori As New Dictionary(Of String, Object) From {
+            {"FactoryName", factoryName}, {"Address", address}, {"VarNameL0", varName}, {"DescL0", descrizione}, {"Unit", unit}, {"Type", type},
+            {"NByte", nByte}, {"Channel_ScalingID", scalingID}, {"Format", format}, {"Min", min}, {"Default", valoreDefault}, {"GroupID", groupID},
+            {"MinGraph", minGraph}, {"Max", max}, {"MaxGraph", max}, {"Signed", signed}, {"ELFVarType", elfVarType}, {"Exportable", exportable}, {"Notes", note},
+            {"TabAdr", tabella.Rows.Count}}
+        For Each valore As KeyValuePair(Of String, Object) In valori
+            If tabella.Columns.Contains(valore.Key) Then riga(valore.Key) = valore.Value
+        Next
+        tabella.Rows.Add(riga)
+        Return tabella.Rows.Count - 1
+    End Function
+
+    ''' <summary>The channel at indice deleted.</summary>
+    Public Sub DeleteChannel(ByVal indice As Integer)
+        Dim tabella As DataTable = DeviceDataSet.Tables("Channels")
+        If indice >= 0 AndAlso indice < tabella.Rows.Count Then tabella.Rows(indice).Delete()
+        SetChangedflag(True)
+    End Sub
+
+    ''' <summary>The first channel made current.</summary>
+    Public Sub SelezionaPrimaCella()
+        If DeviceDataSet.Tables("Channels").Rows.Count > 0 Then GetChannelsControl().VisualizzaCanale(0)
+    End Sub
+
+    ''' <summary>The panel's delete allowed anywhere (True) or on the last channel only.</summary>
+    Public Sub AggiornaStatoCanali(ByVal cambiatiNonConfermati As Boolean)
+        GetDBO().CanaliCambiatiNonConfermati = cambiatiNonConfermati
+    End Sub
+
+End Module
+
+Partial Public Class ChannelsControl
+
+    ''' <summary>The grid and the navigator shown on the device's Channels table.</summary>
+    Public Sub RiempiDataGridCanali()
+        If ChannelsNavigator.BindingSource Is Nothing OrElse ChannelsNavigator.BindingSource.DataSource IsNot DeviceDataSet Then
+            ChannelsNavigator.BindingSource = New BindingSource(DeviceDataSet, "Channels")
+        End If
+        If CHANNELS_ALL.DataSource IsNot ChannelsNavigator.BindingSource Then CHANNELS_ALL.DataSource = ChannelsNavigator.BindingSource
+    End Sub
+
+    ''' <summary>The grid and the navigator shown again from the table.</summary>
+    Private Sub AggiornaBindingCanali(ByVal ricarica As Boolean)
+        RiempiDataGridCanali()
+        If ricarica Then ChannelsNavigator.BindingSource.ResetBindings(False)
+    End Sub
+
+    ''' <summary>Channel indice (base 0) made current: the navigator's position and the grid's row.</summary>
+    Public Sub VisualizzaCanale(ByVal indice As Integer, Optional ByVal ricarica As Boolean = False)
+        RiempiDataGridCanali()
+        If indice < 0 OrElse indice >= ChannelsNavigator.BindingSource.Count Then Exit Sub
+        IndiceRecordCanaleCorrenteBase0 = indice
+        ChannelsNavigator.BindingSource.Position = indice
+        If ricarica Then ChannelsNavigator.BindingSource.ResetCurrentItem()
+        If indice < CHANNELS_ALL.Rows.Count AndAlso CHANNELS_ALL.Columns.Count > 0 Then CHANNELS_ALL.CurrentCell = CHANNELS_ALL.Rows(indice).Cells(CHANNELS_ALL.FirstDisplayedScrollingColumnIndex)
+    End Sub
+
+    ''' <summary>Suspends (True) or restores the grid's and navigator's change events; gives back whether they were suspended.</summary>
+    Private Function SospendiEventiCanali(ByVal sospendi As Boolean) As Boolean
+        SospendiEventiCanali = Not bindingEnabled
+        bindingEnabled = Not sospendi
+        If ChannelsNavigator.BindingSource IsNot Nothing Then ChannelsNavigator.BindingSource.RaiseListChangedEvents = Not sospendi
+    End Function
+
+    ''' <summary>The grid read-only while an add or delete runs.</summary>
+    Private Sub DisabilitaModifiche(ByVal griglia As DataGridView)
+        griglia.EndEdit()
+        griglia.ReadOnly = True
+    End Sub
+
+    ''' <summary>The grid made editable again and the change of table tabella marked for saving.</summary>
+    Private Sub UpdateRecord(ByVal aggiunto As Boolean, ByVal segna As Boolean, ByVal tabella As String, ByVal accetta As Boolean, ByVal modificabile As Boolean)
+        CHANNELS_ALL.ReadOnly = Not modificabile
+        If accetta Then DeviceDataSet.Tables(tabella).AcceptChanges()
+        If segna OrElse DeviceDataSet.Tables(tabella).GetChanges IsNot Nothing Then SetChangedflag(True)
+    End Sub
+
+    ''' <summary>The first selected channel of the grid made current.</summary>
+    Private Sub AggiornaSelezioneCanali()
+        If CHANNELS_ALL.SelectedCells.Count > 0 Then VisualizzaCanale(CHANNELS_ALL.SelectedCells(0).RowIndex)
+    End Sub
+
+    ''' <summary>The grid's columns sized to their contents.</summary>
+    Private Sub AggiornaColonneCanali()
+        CHANNELS_ALL.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.DisplayedCells)
+    End Sub
+
+    ''' <summary>The grid's headers in the language chosen (text LABEL_CH_column of the editor's menu), else the column's name.</summary>
+    Private Sub AggiornaIntestazioniCanali()
+        For Each colonna As DataGridViewColumn In CHANNELS_ALL.Columns
+            Dim testo As String = GetLangItem("frmDeviceEditor", "LABEL_CH_" & colonna.DataPropertyName.ToUpper, Nothing)
+            colonna.HeaderText = If(testo = "", colonna.DataPropertyName, testo)
+        Next
+    End Sub
+
+End Class
+End Namespace
