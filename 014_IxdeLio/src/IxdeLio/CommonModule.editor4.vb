@@ -10,6 +10,9 @@ Partial Module CommonModule
     ''' <summary>Set by a panel's change that the data set does not show (a row deleted and accepted, a setting); Save clears it.</summary>
     Public DeviceChanged As Boolean
 
+    ''' <summary>Set when the editor closes: its dialogs' timers then close them.</summary>
+    Public ChiusuraAutomatica As Boolean
+
     ''' <summary>Marks the device as changed (or saved, False).</summary>
     Public Sub SetChangedflag(ByVal modificato As Boolean)
         DeviceChanged = modificato
@@ -64,6 +67,13 @@ Partial Module CommonModule
     Public Sub CorreggiSelezioneVerticalScrollBarDataGridView(ByVal griglia As DataGridView)
         If griglia.CurrentRow Is Nothing OrElse griglia.CurrentRow.Displayed Then Exit Sub
         griglia.FirstDisplayedScrollingRowIndex = griglia.CurrentRow.Index
+    End Sub
+
+    ''' <summary>The lists of the editor's channels and scalings panels shown again from the data set, after a change of the scalings.</summary>
+    Public Sub AggiornaEditor()
+        GetChannelsControl().RiempiDataGridCanali()
+        GetChannelsControl().ChannelsNavigator.BindingSource.ResetBindings(False)
+        GetScalingsControl().AggiornaListaScaling()
     End Sub
 
 End Module

@@ -62,7 +62,7 @@ Public Class FormulasControl
                 Dim fr As String = "ID='" & new_nome_Formula & "'"
                 ' A True result is taken as a name clash: message 11 is shown and nothing is
                 ' changed.
-                If CaricaPaginaRicerca("CalibrationFormulas", fr, new_nome_Formula, cur_nome_Formula) Then
+                If uTrovaRecord("CalibrationFormulas", fr, new_nome_Formula, cur_nome_Formula) Then
                     Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 11, {""})
                     Cursor.Current = cur
                     In_SUBMIT_FormulaID = False
@@ -157,7 +157,7 @@ Public Class FormulasControl
             Dim CanDelete As Boolean = True
             Dim strcan As String = ""
             Dim listaReferenze As New List(Of RelatedObjectsType)
-            trova_riferimento(DeviceDataSet, Formuladaeliminare, listaReferenze)
+            trova_riferimento_formula(Formuladaeliminare, CurrentCalibrationTypeID, listaReferenze)
             CanDelete = (listaReferenze.Count = 0)
             If Not CanDelete Then
                 ' Sized to Count - 1 because a VB array bound is the last index. For example, 3
@@ -231,7 +231,7 @@ Public Class FormulasControl
         ' switched to AllCells once, at the end.
         FormulaRelatedObjectsList.Visible = False
         FormulaRelatedObjectsList.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
-        If ACTUAL_DEVICE_LOADED Then
+        If DeviceDataSet IsNot Nothing Then
             Try
                 If Formulas_Navigator.BindingSource IsNot Nothing Then
                     If Formulas_Navigator.BindingSource.Current IsNot Nothing Then
@@ -239,7 +239,7 @@ Public Class FormulasControl
                         Dim ID_Corrente As String = riga.Item("ID")
                         If ID_Corrente <> "" Then
                             Dim listaReferenze As New List(Of RelatedObjectsType)
-                            trova_riferimento_formula(ID_Corrente, DEVICETYPEID, listaReferenze)
+                            trova_riferimento_formula(ID_Corrente, CurrentCalibrationTypeID, listaReferenze)
                             If listaReferenze.Count > 0 Then
                                 ' Adds Count empty rows at once. The loop then fills them by
                                 ' position through i_inList.
@@ -250,7 +250,7 @@ Public Class FormulasControl
                                     ' Rows whose DESCRIPTOR equals DEVICETYPEID or is empty are
                                     ' painted white. All other rows are gray, and AttivaOggetto
                                     ' refuses to jump from a gray row.
-                                    Dim InvalidReferenced As Boolean = (R.DESCRIPTOR = DEVICETYPEID) Or (R.DESCRIPTOR = "")
+                                    Dim InvalidReferenced As Boolean = (R.DESCRIPTOR = CurrentCalibrationTypeID) Or (R.DESCRIPTOR = "")
                                     Dim icell As DataGridViewCell
                                     For Each icell In FormulaRelatedObjectsList.Rows(i_inList).Cells
                                         If Not InvalidReferenced Then
@@ -336,7 +336,7 @@ Public Class FormulasControl
             If er2 Then Exit Sub
             If nome_Formula = "" Then Exit Sub
             Dim filtro_ric As String = "ID='" & nome_Formula & "'"
-            If CaricaPaginaRicerca("CalibrationFormulas", filtro_ric, nome_Formula, "") Then
+            If uTrovaRecord("CalibrationFormulas", filtro_ric, nome_Formula, "") Then
                 Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 11, {""})
             Else
                 Exit Do
@@ -344,7 +344,7 @@ Public Class FormulasControl
         Loop
         Dim lVarNewRow As DataRow = DeviceDataSet.Tables.Item(nomeTabella).NewRow()
         lVarNewRow.Item("ID") = nome_Formula
-        lVarNewRow.Item("CalibrationTypeID") = DEVICETYPEID
+        lVarNewRow.Item("CalibrationTypeID") = CurrentCalibrationTypeID
         lVarNewRow.Item("Formula") = Formula
         lVarNewRow.Item("InverseFormula") = InverseFormula
         DeviceDataSet.Tables.Item(nomeTabella).Rows.Add(lVarNewRow)
@@ -364,7 +364,7 @@ Public Class FormulasControl
         If Not frmDeviceEditor.Enabled Then Exit Sub
         ' Tab order is switched on for the copy, and its previous state is restored after it.
         Dim ABIL_OLD As Boolean = TabOrderAbilitato(True)
-        If CaricamentoInCorso Then
+        If VariabiliLocali.CaricamentoInCorso Then
             If Formulas_Navigator.BindingSource IsNot Nothing Then
                 If Formulas_Navigator.BindingSource.List.Count > 0 Then
 
@@ -452,7 +452,7 @@ Public Class FormulasControl
         ' formula and whose Var_FormulaID is empty. For example, type T1 and formula LIN give
         ' "(CalibrationTypeID='T1') AND (Var_ScalingID='LIN') AND (Var_FormulaID='') AND
         ' (IsArray=False)". A null Var_FormulaID does not compare equal to '' in this filter.
-        Dim selectionString As String = "(CalibrationTypeID='" & DEVICETYPEID & "') AND (Var_ScalingID='" & NOMEFormulaCorrenteInForm() & "') AND (Var_FormulaID='') AND (IsArray=False)"
+        Dim selectionString As String = "(CalibrationTypeID='" & CurrentCalibrationTypeID & "') AND (Var_ScalingID='" & FORMULA_ID.Text & "') AND (Var_FormulaID='') AND (IsArray=False)"
         AvailableVariables.Items.Clear()
         For Each externalvar As DataRow In DeviceDataSet.Tables("CalibrationValues").Select(selectionString)
             AvailableVariables.Items.Add(externalvar("FactoryName"))
@@ -515,7 +515,7 @@ Public Class FormulasControl
 
     Private Sub RICERCATO_formula_KeyDown(sender As Object, e As KeyEventArgs) Handles RICERCATO_Formula.KeyDown
         If e.KeyCode = Keys.Enter Then
-            MovimentaSecondoRicerca(RICERCATO_Formula.Text, Formulas_Navigator)
+            GeneralControlFind(RICERCATO_Formula.Text, Formulas_Navigator)
         End If
     End Sub
 
@@ -627,11 +627,11 @@ Public Class FormulasControl
         ' This call is required by the designer.
         InitializeComponent()
 
-        AddHandler RICERCATO_Formula.Control.PreviewKeyDown, AddressOf SearchTextBox_PreviewKeyDown
+        AddHandler RICERCATO_Formula.Control.PreviewKeyDown, AddressOf Ricerca_PreviewKeyDown
 
-        RICERCATO_Formula.ToolTipText = TXT27
+        RICERCATO_Formula.ToolTipText = GetLangItem("frmDeviceEditor", "TXT27", Nothing)
 
-        InitTXT23(Me)
+        ImpostaControllo(Me)
         Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, "frmDeviceEditor", True)
 
         Formula_Help.Text = GetLangItem("ToolTip", "CALIBRATIONBASEDSCALING", New String() {})
@@ -642,7 +642,7 @@ Public Class FormulasControl
         Formulas_Navigator_Elimina.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE", Nothing)
         Formulas_Navigator_EliminaInutilizzati.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE_UNUSED", Nothing)
 
-        SetToolStripNavigation(Formulas_Navigator)
+        ImpostaNavigator(Formulas_Navigator)
         ' Until a BindingSource is attached, this leaves delete, rename and editing disabled.
         AggiornaNavigationBar()
     End Sub

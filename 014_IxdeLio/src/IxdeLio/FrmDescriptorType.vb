@@ -40,7 +40,7 @@ Public Class FrmDescriptorType
 
     End Sub
     Private Sub FrmDescriptorType_Load(sender As Object, e As EventArgs) Handles Me.Load
-        EvneZa.Carico_lingua_form(BRISATIXForm_Caricamento, BRISATIX_Language, Me, Me.Name, True)
+        EvneZa.Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, Me.Name, True)
 
         ' If the calibrations are not valid, the list stays empty, which disables OK below.
         If ECTCalibrationMethods.CalibrazioniValide(MyDb) Then
@@ -58,7 +58,7 @@ Public Class FrmDescriptorType
     Private Sub TimerChiusura_Tick(sender As Object, e As EventArgs) Handles TimerChiusura.Tick
         ' The timer polls this every 250 ms, so the dialog closes itself when the application
         ' shuts down; errors from Close are ignored.
-        If BRISATIXLinearizzazione.ChiusuraBRISATIX Then
+        If ChiusuraAutomatica Then
             Try
                 Me.Close()
             Catch ex As Exception

@@ -972,7 +972,7 @@ Public Class FrmScalingEdit
         ' The timer runs every 250 ms from construction and closes the dialog when the
         ' automatic-close flag is set. ConfermaModifiche keeps its current value, and an exception
         ' from Close is ignored.
-        If ModuloChiusura.ChiusuraAutomatica Then
+        If ChiusuraAutomatica Then
             Try
                 Close()
             Catch ex As Exception

@@ -55,7 +55,7 @@ Public Class FrmSpecialFunctions
         RendiInvisibiliControlliInRigaX(3)
         RendiInvisibiliControlliInRigaX(4)
         RendiInvisibiliControlliInRigaX(5)
-        If Gestione_interleaving_BRISATIX = False Then
+        If Gestione_interleaving_ECT = False Then
             ' The oscilloscope row is shown only when Gestione_interleaving_BRISATIX is set.
             RendiInvisibiliControlliInRigaX(7)
         End If
@@ -149,7 +149,7 @@ Public Class FrmSpecialFunctions
         If DeviceDataSet.Tables.Contains("TabDatalogger") Then
             ' Removing asks for confirmation first. Answering No leaves the table and the flags
             ' untouched.
-            Dim result As MsgBoxResult = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 68, LabelDatalogger.Text)
+            Dim result As MsgBoxResult = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 68, {LabelDatalogger.Text})
 
             If result = MsgBoxResult.Yes Then
                 DeviceDataSet.Tables.Remove("TabDatalogger")
@@ -165,10 +165,10 @@ Public Class FrmSpecialFunctions
 
             ' Only files directly in the templates folder whose names end in
             ' dataloggertemplate.XML are offered.
-            RicercaFilesInDirectory(GET_Directory_Installation_BRISATIX("") & "\templates", "*" & "dataloggertemplate.XML", filenames)
+            RicercaFilesInDirectory(GET_Directory_Installation_ECT("") & "\templates", "*" & "dataloggertemplate.XML", filenames)
             Dim _Form_lista_strighe_a_scelta As New FrmListaStringhePlain
 
-            Carico_lingua_form(sFunzione, Id_form_corrente, _Form_lista_strighe_a_scelta, "frmListaStringhePlain", True)
+            Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, _Form_lista_strighe_a_scelta, "frmListaStringhePlain", True)
 
             Dim XMLfullpath As String = ""
             _Form_lista_strighe_a_scelta.Text = "Template"
@@ -197,19 +197,19 @@ Public Class FrmSpecialFunctions
 
             _Form_lista_strighe_a_scelta.CaricaValori()
 
-            Dim Manual_mode_value As Boolean = Manual_mode
+            Dim Manual_mode_value As Boolean = SharedVars.extern_DialogIsActive
 
 
             ' Manual_mode is forced on only while the picker is open, then restored to its
             ' previous value.
-            Manual_mode = True
-            _Form_lista_strighe_a_scelta.ShowDialog(FrmMain)
-            Manual_mode = Manual_mode_value
+            SharedVars.extern_DialogIsActive = True
+            _Form_lista_strighe_a_scelta.ShowDialog(frmDeviceEditor)
+            SharedVars.extern_DialogIsActive = Manual_mode_value
 
             ' My_Record stays Nothing when no template is chosen, and then nothing is added.
             If _Form_lista_strighe_a_scelta.My_Record IsNot Nothing Then
                 ' The path is rebuilt from the listed name without its extension plus ".XML".
-                XMLfullpath = GET_Directory_Installation_BRISATIX("") & "\templates\" & _Form_lista_strighe_a_scelta.My_Record(0)("Template") & ".XML"
+                XMLfullpath = GET_Directory_Installation_ECT("") & "\templates\" & _Form_lista_strighe_a_scelta.My_Record(0)("Template") & ".XML"
                 AggiungiTabellaDaXML("TabDatalogger", XMLfullpath)
                 Aggiungi_stringa_a_LOG_window()
                 VerificaAttivazioneFunzioniSpeciali()
@@ -246,7 +246,7 @@ Public Class FrmSpecialFunctions
             Dim ds_new As New DataSet
             ds_new.ReadXml(nomeXML)
             If Not ds_new.Tables.Contains(nometabella) Then
-                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 69, nometabella)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 69, {nometabella})
                 Exit Sub
             End If
 
@@ -354,7 +354,7 @@ Public Class FrmSpecialFunctions
     ''' the dialog once TornadoIntodalManuale is set.
     ''' </summary>
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles TimerChiusura.Tick
-        If TornadoIntodalManuale = True Then
+        If ChiusuraAutomatica = True Then
             Try
                 Me.Close()
             Catch ex As Exception
@@ -368,7 +368,7 @@ Public Class FrmSpecialFunctions
     End Sub
     Private Sub OscilloscopePictureBox_Click(sender As Object, e As EventArgs) Handles OscilloscopePictureBox.Click
         If DeviceDataSet.Tables.Contains("TabOscilloscope") Then
-            Dim result As MsgBoxResult = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 68, LabelOscilloscope.Text)
+            Dim result As MsgBoxResult = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 68, {LabelOscilloscope.Text})
 
             If result = MsgBoxResult.Yes Then
                 DeviceDataSet.Tables.Remove("TabOscilloscope")
@@ -377,17 +377,17 @@ Public Class FrmSpecialFunctions
                 Modifiche_string_OPF += vbCrLf & "TabOscilloscope" & " was removed"
                 ' The oscilloscope tables are refreshed after both removing and adding
                 ' TabOscilloscope.
-                AggiornaTabelleOscilloscopio()
+                VerificaAttivazioneFunzioniSpeciali()
                 VerificaAttivazioneFunzioniSpeciali()
 
             End If
         Else
             Dim filenames As New List(Of String)
 
-            RicercaFilesInDirectory(GET_Directory_Installation_BRISATIX("") & "\templates", "*" & "oscilloscopetemplate.XML", filenames)
+            RicercaFilesInDirectory(GET_Directory_Installation_ECT("") & "\templates", "*" & "oscilloscopetemplate.XML", filenames)
             Dim _Form_lista_strighe_a_scelta As New FrmListaStringhePlain
 
-            Carico_lingua_form(sFunzione, Id_form_corrente, _Form_lista_strighe_a_scelta, "frmListaStringhePlain", True)
+            Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, _Form_lista_strighe_a_scelta, "frmListaStringhePlain", True)
 
             Dim XMLfullpath As String = ""
             _Form_lista_strighe_a_scelta.Text = "Template"
@@ -416,24 +416,24 @@ Public Class FrmSpecialFunctions
 
             _Form_lista_strighe_a_scelta.CaricaValori()
 
-            Dim Manual_mode_value As Boolean = Manual_mode
+            Dim Manual_mode_value As Boolean = SharedVars.extern_DialogIsActive
 
 
-            Manual_mode = True
-            _Form_lista_strighe_a_scelta.ShowDialog(FrmMain)
-            Manual_mode = Manual_mode_value
+            SharedVars.extern_DialogIsActive = True
+            _Form_lista_strighe_a_scelta.ShowDialog(frmDeviceEditor)
+            SharedVars.extern_DialogIsActive = Manual_mode_value
 
             If _Form_lista_strighe_a_scelta.My_Record IsNot Nothing Then
-                XMLfullpath = GET_Directory_Installation_BRISATIX("") & "\templates\" & _Form_lista_strighe_a_scelta.My_Record(0)("Template") & ".XML"
+                XMLfullpath = GET_Directory_Installation_ECT("") & "\templates\" & _Form_lista_strighe_a_scelta.My_Record(0)("Template") & ".XML"
                 AggiungiTabellaDaXML("TabOscilloscope", XMLfullpath)
-                AggiornaTabelleOscilloscopio()
+                VerificaAttivazioneFunzioniSpeciali()
                 VerificaAttivazioneFunzioniSpeciali()
             End If
             _Form_lista_strighe_a_scelta.Dispose()
 
         End If
         ' This runs after every click, including a cancelled confirmation or picker.
-        AggiornaID_Tabella_Deviceset_OPF()
+        VerificaAttivazioneFunzioniSpeciali()
 
     End Sub
 

@@ -291,7 +291,6 @@ Partial Public Class ScalingsControl
             ' rows in table order.
             GetScalingsControl().ScalingsNavigator.BindingSource.Position = DeviceDataSet.Tables(tableName).Rows.Count - 1
             CaricaDatiScala()
-            LoadScalingsSelectors(True)
             AggiornaEditor()
             AbilitaPulsantiScaling()
         End If

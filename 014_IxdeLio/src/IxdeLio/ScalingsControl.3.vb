@@ -130,8 +130,7 @@ sender As Object, e As KeyEventArgs
         ' data and the related-object list are reloaded afterwards, so the panel shows the state
         ' after removal.
         FunLavoro.ChiudiDataset(DeviceDataSet)
-        FunLavoro.Inizializza(True)
-        FunLavoro.AggiornaWhereMacchine()
+        AggiornaEditor()
         RemoveUnusedScalings()
         CaricaDatiScala()
         AggiornaListaScalingCollegati()
@@ -288,9 +287,8 @@ sender As Object, e As KeyEventArgs
             ' After a confirmed edit the panel is reloaded, the file is marked modified and the
             ' working data is reinitialised, in that order.
             CaricaDatiScala()
-            FunLavoro.SegnaModificato(CommonModuleDEV.FileCorrente)
-            FunLavoro.Inizializza(True)
-            FunLavoro.AggiornaWhereMacchine()
+            SetChangedflag(True)
+            AggiornaEditor()
 
         End If
 

@@ -32,8 +32,8 @@ Public Class frmBits
         InitializeComponent()
 
         ' Aggiungere le eventuali istruzioni di inizializzazione dopo la chiamata a InitializeComponent().
-        SessionHelpers.ArraySettings.Apply(Me)
-        Carico_lingua_form(LanguageCatalog.Translations, EditorSession.ProjectContext.LanguageId, Me, "frmBits", True)
+        ImpostaControllo(Me)
+        Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, "frmBits", True)
 
         FirstTime = True
         ' load bits from parent form

@@ -1,0 +1,81 @@
+Imports CalneZa.StringModule
+
+Namespace IxdeLio
+''' <summary>An object that uses a formula: its name, table, descriptor (calibration type), channel address or offset, and part (0 value, 1–3 breakpoints).</summary>
+Public Class RelatedObjectsType
+    Public FACTORY_NAME As String
+    Public TABLE_NAME As String
+    Public DESCRIPTOR As String
+    Public TAB_ADRESS As Integer
+    Public OffsetByte As Integer
+    Public DimensionIndex As Integer
+End Class
+
+''' <summary>The editor's state that its panels share and read by this name.</summary>
+Module VariabiliLocali
+    ''' <summary>Set while a panel fills its fields from the data set.</summary>
+    Public CaricamentoInCorso As Boolean
+    ''' <summary>The channels grid may be sorted by a click on a column header.</summary>
+    Public OrdinamentoCanaliAbilitato As Boolean
+End Module
+
+Partial Public Class FormulasControl
+
+    ''' <summary>Whether unused formulas were deleted, and which, in this session.</summary>
+    Private DELETE_COUNTER As Boolean
+    Private DeletingLog As String = ""
+
+    Private tabOrderAttivo As Boolean
+
+    ''' <summary>The panel's fields, references and buttons shown again from the current formula.</summary>
+    Private Sub CaricaPagina(ByVal ricarica As Boolean)
+        If ricarica AndAlso Formulas_Navigator.BindingSource IsNot Nothing Then Formulas_Navigator.BindingSource.ResetBindings(False)
+        AggiornaListaFormulaCollegati()
+        AggiornaNavigationBar()
+    End Sub
+
+    ''' <summary>Tab order row by row on (True) or left as designed; gives back the previous state.</summary>
+    Private Function TabOrderAbilitato(ByVal attivo As Boolean) As Boolean
+        TabOrderAbilitato = tabOrderAttivo
+        If attivo AndAlso Not tabOrderAttivo Then Call New SMcMaster.TabOrderManager(Me).SetTabOrder(SMcMaster.TabOrderManager.TabScheme.AcrossFirst)
+        tabOrderAttivo = attivo
+    End Function
+
+    ''' <summary>A name for a new formula: FORMULA_n, the first n no formula has.</summary>
+    Private Function formcambia(ByRef formula As String) As String
+        Dim n As Integer = 1
+        While uTrovaRecord("CalibrationFormulas", "ID='FORMULA_" & n & "'", "", "")
+            n += 1
+        End While
+        Return "FORMULA_" & n
+    End Function
+
+End Class
+
+Partial Module CommonModule
+
+    ''' <summary>Each channel, virtual channel and calibration object part that uses formula idFormula.</summary>
+    Public Sub trova_riferimento_formula(ByVal idFormula As String, ByVal descrittore As String, ByVal lista As List(Of RelatedObjectsType))
+        For Each tabella As DataTable In DeviceDataSet.Tables
+            If tabella.TableName = "CalibrationFormulas" Then Continue For
+            For parte As Integer = 0 To 3
+                Dim colonna As String = If(parte = 0, "Var_FormulaID", "BreakPoint" & parte & "_FormulaID")
+                If tabella.TableName = "Channels" OrElse tabella.TableName = "VirtualChannels" Then colonna = If(parte = 0, tabella.TableName.TrimEnd("s"c) & "_FormulaID", "")
+                If colonna = "" OrElse Not tabella.Columns.Contains(colonna) Then Continue For
+                For Each riga As DataRow In tabella.Rows
+                    If riga.RowState = DataRowState.Deleted OrElse StringaNonNull(riga, colonna) <> idFormula Then Continue For
+                    lista.Add(New RelatedObjectsType With {.FACTORY_NAME = StringaNonNull(riga, "FactoryName"), .TABLE_NAME = tabella.TableName, .DESCRIPTOR = StringaNonNull(riga, "CalibrationTypeID"),
+                        .TAB_ADRESS = CInt(Val(StringaNonNull(riga, "TabAdr"))), .OffsetByte = CInt(Val(StringaNonNull(riga, "OffsetByte"))), .DimensionIndex = parte})
+                Next
+            Next
+        Next
+    End Sub
+
+    ''' <summary>Sets whether a panel is filling its fields; gives back the previous state.</summary>
+    Public Function ImpostaCaricamentoInCorso(ByVal inCorso As Boolean) As Boolean
+        ImpostaCaricamentoInCorso = VariabiliLocali.CaricamentoInCorso
+        VariabiliLocali.CaricamentoInCorso = inCorso
+    End Function
+
+End Module
+End Namespace
