@@ -16,6 +16,7 @@ Partial Module CommonModule
     ''' <summary>Marks the device as changed (or saved, False).</summary>
     Public Sub SetChangedflag(ByVal modificato As Boolean)
         DeviceChanged = modificato
+        fCLw40Oveky4EmgcmsmN.frmDeviceEditor.MakeSaveButtonsAvailable(False)
     End Sub
 
     Public Function HasPendingModifications() As Boolean

@@ -1,0 +1,23 @@
+Namespace fCLw40Oveky4EmgcmsmN
+''' <summary>
+''' The Save and Validate buttons, offered while the device has changes to save: the data set's own
+''' or those CommonModule's changed flag holds (fixes made while loading, edits the panels report).
+''' </summary>
+Partial Friend Class frmDeviceEditor
+
+    ''' <summary>What the load fixed, one line each.</summary>
+    Private DataModification As String = ""
+
+    Public Sub AziendaDeviceModified(ByVal modified As Boolean)
+        SetChangedflag(modified)
+    End Sub
+
+    ''' <summary>Save and Validate are offered while changes are pending, unless locked.</summary>
+    Public Sub MakeSaveButtonsAvailable(ByVal locked As Boolean)
+        Dim pending As Boolean = HasPendingModifications() OrElse (DeviceDataSet IsNot Nothing AndAlso DeviceDataSet.HasChanges)
+        salvaToolStripMenuItem.Enabled = pending AndAlso Not locked
+        validaIstantaneo.Enabled = pending AndAlso Not locked
+    End Sub
+
+End Class
+End Namespace
