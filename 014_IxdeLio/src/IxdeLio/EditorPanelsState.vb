@@ -49,12 +49,6 @@ End Class
 End Namespace
 
 Namespace IxdeLio
-Partial Class InterfaceControl
-    Private Form_inuse As Boolean
-End Class
-End Namespace
-
-Namespace IxdeLio
 Partial Class MemoryDownloadControl
     Private AllowUserInteraction As Boolean
 End Class

@@ -1,7 +1,7 @@
 Namespace IxdeLio
 ''' <summary>
 ''' Grid of variables from the image with the current and maximum result counts. The chosen row is
-''' written into CacheVariabili and FrmElfcode.FrmELFSymbolsCheck.
+''' written into CacheVariabili and ElfSymbolsForm.
 ''' </summary>
 Public Class ListaVariabiliElfe
     ''' <summary>
@@ -44,22 +44,22 @@ Public Class ListaVariabiliElfe
         ' Needs grid columns named NByte, ELFVarType, Address and FactoryName. CByte below throws,
         ' uncaught, outside 0..255.
         CacheVariabili.Variabile_Corrente.addressInt = CInt(ListaElfa.Rows(riga).Cells("NByte").Value)
-        FrmElfcode.FrmELFSymbolsCheck.AggiornaTipoInListaCode(CacheVariabili.Variabile_Corrente.addressInt, 0)
+        ElfSymbolsForm.AggiornaTipoInListaCode(CacheVariabili.Variabile_Corrente.addressInt, 0)
         CacheVariabili.Variabile_Corrente.indexvartype = CByte(ListaElfa.Rows(riga).Cells("ELFVarType").Value)
         CacheVariabili.Variabile_Corrente.address = CStr(ListaElfa.Rows(riga).Cells("Address").Value)
-        FrmElfcode.FrmELFSymbolsCheck.NewName.Text = CStr(ListaElfa.Rows(riga).Cells("FactoryName").Value)
+        ElfSymbolsForm.NewName.Text = CStr(ListaElfa.Rows(riga).Cells("FactoryName").Value)
         Dim nuovaselezione As Boolean = True
-        If Not FrmElfcode.FrmELFSymbolsCheck.MyObjectsNavigator.BindingSource.Current Is Nothing Then
-            Dim _riga1 As DataRow = CType(FrmElfcode.FrmELFSymbolsCheck.MyObjectsNavigator.BindingSource.Current, DataRowView).Row
+        If Not ElfSymbolsForm.MyObjectsNavigator.BindingSource.Current Is Nothing Then
+            Dim _riga1 As DataRow = CType(ElfSymbolsForm.MyObjectsNavigator.BindingSource.Current, DataRowView).Row
             ' Not a new selection only when the chosen name equals FactoryName of the navigator's
             ' current row.
-            nuovaselezione = FrmElfcode.FrmELFSymbolsCheck.NewName.Text <> CStr(_riga1.Item("FactoryName"))
+            nuovaselezione = ElfSymbolsForm.NewName.Text <> CStr(_riga1.Item("FactoryName"))
         Else
             nuovaselezione = True
         End If
 
-        FrmElfcode.FrmELFSymbolsCheck.AggiornaListaVariabili(FrmElfcode.FrmELFSymbolsCheck.NewName.Text, nuovaselezione)
-        FrmElfcode.FrmELFSymbolsCheck.CorreggiSizeArray()
+        ElfSymbolsForm.AggiornaListaVariabili(ElfSymbolsForm.NewName.Text, nuovaselezione)
+        ElfSymbolsForm.CorreggiSizeArray()
 
     End Sub
 
@@ -138,6 +138,13 @@ Public Class ListaVariabiliElfe
         _MaxResultCountCorrente = CInt(MaxResultCount.Text)
 
     End Sub
+
+    ''' <summary>The ELF symbols' form the list is in.</summary>
+    Private ReadOnly Property ElfSymbolsForm As FrmELFSymbolsCheck
+        Get
+            Return DirectCast(FindForm(), FrmELFSymbolsCheck)
+        End Get
+    End Property
 
     Private Sub ListaElfa_KeyDown(sender As Object, e As KeyEventArgs) Handles ListaElfa.KeyDown
         If e.KeyCode = Keys.Enter Then

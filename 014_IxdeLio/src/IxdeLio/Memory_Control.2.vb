@@ -53,27 +53,27 @@ Partial Public Class Memory_Control
 
                 ' The column name comes from the language number. Str puts a leading space before
                 ' positive numbers, so Trim is needed: language 2 gives "DescL2", not "DescL 2".
-                MemoryItemDescription.Text = CStr(MemoryMapDataRow("DescL" & Trim(Str(SelectedLanguage))))
+                MemoryItemDescription.Text = CStr(MemoryMapDataRow("DescL" & Trim(Str(SharedVars.extern_Selected_Language))))
 
                 ' The Tag holds the same column name the text was read from.
-                MemoryItemDescription.Tag = "DescL" & Trim(Str(SelectedLanguage))
+                MemoryItemDescription.Tag = "DescL" & Trim(Str(SharedVars.extern_Selected_Language))
 
                 SRecordStartAddress.Text = MemoryMapDataRow("SRecordStartAddress")
-                VToolTip.SetToolTip(SRecordStartAddress, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
+                ToolTipControlli.SetToolTip(SRecordStartAddress, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
 
                 SRecordMaxSize.Text = MemoryMapDataRow("SRecordMaxSize")
-                VToolTip.SetToolTip(SRecordMaxSize, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "SIZE"))
+                ToolTipControlli.SetToolTip(SRecordMaxSize, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "SIZE"))
 
                 SRecordFill.Text = MemoryMapDataRow("SRecordFill")
-                VToolTip.SetToolTip(SRecordFill, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "FILLER"))
+                ToolTipControlli.SetToolTip(SRecordFill, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "FILLER"))
                 ' This column is optional. When it is absent, the checkbox keeps whatever state
                 ' the previous record left.
                 If MemoryMapDataRow.Table.Columns.Contains("SRecordAutoGen") Then AutomaticallyCreateS19CopyOfHdrCptFile.Checked = MemoryMapDataRow("SRecordAutoGen")
-                VToolTip.SetToolTip(AutomaticallyCreateS19CopyOfHdrCptFile, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "CHECK_AUTO_SRecord"))
+                ToolTipControlli.SetToolTip(AutomaticallyCreateS19CopyOfHdrCptFile, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "CHECK_AUTO_SRecord"))
 
                 IDBox.Text = MemoryMapDataRow("ID")
                 BinaryBox.Checked = MemoryMapDataRow("Binary_Format")
-                VToolTip.SetToolTip(BinaryBox, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "BINARYFORMAT"))
+                ToolTipControlli.SetToolTip(BinaryBox, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "BINARYFORMAT"))
                 ' Hidden by default; the Select below shows it again for calibration types 1 to 3.
                 BinaryBox.Visible = False
                 ' The combo index is the stored calibration type, so item order must match the
@@ -130,10 +130,10 @@ Partial Public Class Memory_Control
                 MainCalibrationParametersGroup.Visible = CInt(MemoryMapDataRow("CalibrationType")) = 1
 
                 XA_FlashStartAddress.Text = MemoryMapDataRow("XA_FlashStartAddress")
-                VToolTip.SetToolTip(XA_FlashStartAddress, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS_K1") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
+                ToolTipControlli.SetToolTip(XA_FlashStartAddress, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS_K1") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
 
                 ReadableByApplicationCheck.Checked = MemoryMapDataRow("ReadableByApplication")
-                VToolTip.SetToolTip(ReadableByApplicationCheck, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "READABLEBYAPP"))
+                ToolTipControlli.SetToolTip(ReadableByApplicationCheck, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "READABLEBYAPP"))
                 ' The address group only applies when the application can read this memory.
                 MMAddressGB.Visible = ReadableByApplicationCheck.Checked
 
@@ -141,13 +141,13 @@ Partial Public Class Memory_Control
                 ' In mode 2 this field can hold a value, so the tooltip explains values before
                 ' addresses.
                 If ModeComboBox.SelectedIndex = 2 Then
-                    VToolTip.SetToolTip(XA_AMMStartAddress, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "VALUE") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
+                    ToolTipControlli.SetToolTip(XA_AMMStartAddress, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "VALUE") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
                 Else
-                    VToolTip.SetToolTip(XA_AMMStartAddress, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
+                    ToolTipControlli.SetToolTip(XA_AMMStartAddress, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
                 End If
 
                 XAV_SizeBox.Text = MemoryMapDataRow("XAV_SizeValue")
-                VToolTip.SetToolTip(XAV_SizeBox, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "VALUE") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
+                ToolTipControlli.SetToolTip(XAV_SizeBox, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "VALUE") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
 
                 ' The range is given either by a size or by a stop address. When a size is present
                 ' the stop address is blanked, so only one of the two is ever shown.
@@ -156,46 +156,46 @@ Partial Public Class Memory_Control
                 Else
                     XA_AMMStopAddress.Text = ""
                 End If
-                VToolTip.SetToolTip(XA_AMMStopAddress, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
+                ToolTipControlli.SetToolTip(XA_AMMStopAddress, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
 
 
                 XAV_PageSizeValue.Text = MemoryMapDataRow("XAV_PageSizeValue")
-                VToolTip.SetToolTip(XAV_PageSizeValue, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "PAGESIZE") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "VALUE_E"))
+                ToolTipControlli.SetToolTip(XAV_PageSizeValue, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "PAGESIZE") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "VALUE_E"))
 
                 ' The same helper reads both delays; the "_PermanentWrite" suffix selects the
                 ' permanent-write column set.
-                ByteUpdateDelay.Text = DorroLio.ZenbeDor.ByteUpdateDelayFromOpenedDatabase(MemoryMapDataRow)
-                VToolTip.SetToolTip(ByteUpdateDelay, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "CALIBRATIONPAUSE"))
+                ByteUpdateDelay.Text = DorroLio.ZenbeDor.ByteUpdateDelayFromOpenedDatabase(MemoryMapDataRow, "")
+                ToolTipControlli.SetToolTip(ByteUpdateDelay, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "CALIBRATIONPAUSE"))
 
 
                 XA_AMMStartAddress_PermanentWrite.Text = MemoryMapDataRow("XA_AMMStartAddress_PermanentWrite")
                 If ModeComboBox.SelectedIndex = 2 Then
-                    VToolTip.SetToolTip(XA_AMMStartAddress_PermanentWrite, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "VALUE") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
+                    ToolTipControlli.SetToolTip(XA_AMMStartAddress_PermanentWrite, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "VALUE") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
                 Else
-                    VToolTip.SetToolTip(XA_AMMStartAddress_PermanentWrite, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
+                    ToolTipControlli.SetToolTip(XA_AMMStartAddress_PermanentWrite, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
                 End If
 
                 XAV_SizeBox_PermanentWrite.Text = MemoryMapDataRow("XAV_SizeValue_PermanentWrite")
-                VToolTip.SetToolTip(XAV_SizeBox_PermanentWrite, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "VALUE") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
+                ToolTipControlli.SetToolTip(XAV_SizeBox_PermanentWrite, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "VALUE") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
 
                 If XAV_SizeBox_PermanentWrite.Text = "" Then
                     XA_AMMStopAddress_PermanentWrite.Text = MemoryMapDataRow("XA_AMMStopAddress_PermanentWrite")
                 Else
                     XA_AMMStopAddress_PermanentWrite.Text = ""
                 End If
-                VToolTip.SetToolTip(XA_AMMStopAddress_PermanentWrite, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
+                ToolTipControlli.SetToolTip(XA_AMMStopAddress_PermanentWrite, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
 
                 XAV_PageSizeValue_PermanentWrite.Text = MemoryMapDataRow("XAV_PageSizeValue_PermanentWrite")
-                VToolTip.SetToolTip(XAV_PageSizeValue_PermanentWrite, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "PAGESIZE") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "VALUE_E"))
+                ToolTipControlli.SetToolTip(XAV_PageSizeValue_PermanentWrite, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "PAGESIZE") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "VALUE_E"))
 
                 ByteUpdateDelay_PermanentWrite.Text = DorroLio.ZenbeDor.ByteUpdateDelayFromOpenedDatabase(MemoryMapDataRow, "_PermanentWrite")
-                VToolTip.SetToolTip(ByteUpdateDelay_PermanentWrite, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "CALIBRATIONPAUSE"))
+                ToolTipControlli.SetToolTip(ByteUpdateDelay_PermanentWrite, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "CALIBRATIONPAUSE"))
 
                 EditableBox.Checked = MemoryMapDataRow("Editable")
-                VToolTip.SetToolTip(EditableBox, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "EDITABLE"))
+                ToolTipControlli.SetToolTip(EditableBox, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "EDITABLE"))
 
                 ReadOnlyBox.Checked = MemoryMapDataRow("ReadOnly")
-                VToolTip.SetToolTip(ReadOnlyBox, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "READONLY"))
+                ToolTipControlli.SetToolTip(ReadOnlyBox, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "READONLY"))
 
                 LearnEnable.Checked = MemoryMapDataRow("LearnEnable")
 
@@ -236,7 +236,7 @@ Partial Public Class Memory_Control
                 MaxShutDownTime.Text = CStr(MemoryMapDataRow("MaxShutDownTime"))
 
                 XA_ShutDownTimeAddressBox.Text = MemoryMapDataRow("XA_ShutDownTimeAddress")
-                VToolTip.SetToolTip(XA_ShutDownTimeAddressBox, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
+                ToolTipControlli.SetToolTip(XA_ShutDownTimeAddressBox, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
                 G1ScalingShutDownTime.Text = MemoryMapDataRow("G1ScalingShutDownTime")
                 O1ScalingShutDownTime.Text = MemoryMapDataRow("O1ScalingShutDownTime")
                 G2ScalingShutDownTime.Text = MemoryMapDataRow("G2ScalingShutDownTime")
@@ -256,7 +256,7 @@ Partial Public Class Memory_Control
                     LabelReset.Visible = False
                 End If
 
-                VToolTip.SetToolTip(XA_ResetECUAddress, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
+                ToolTipControlli.SetToolTip(XA_ResetECUAddress, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS") & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP"))
 
                 MaxDownloadBuffer.Text = MemoryMapDataRow("MaxDownloadBuffer")
 

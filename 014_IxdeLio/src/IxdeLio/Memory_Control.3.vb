@@ -16,10 +16,10 @@ Partial Public Class Memory_Control
     Inherits System.Windows.Forms.UserControl
 
     ''' <summary>
-    ''' MemoryMapPrec is handed to every text-box helper in this region, so all the memory-map boxes
+    ''' Current_Memory_Pos is handed to every text-box helper in this region, so all the memory-map boxes
     ''' share it.
     ''' </summary>
-    Private MemoryMapPrec As Integer
+    Private Current_Memory_Pos As Integer
 
 #Region "MEMORYMAP"
     Private Sub ToDeviceViaComboBox_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ToDeviceViaComboBox.SelectedIndexChanged
@@ -114,8 +114,8 @@ Partial Public Class Memory_Control
 
                     ' NK uses the "_HDR" tooltip keys, while IAV_EES25 uses the same keys without
                     ' the suffix for the same two boxes.
-                    ToolTip1.SetToolTip(ExternalApplicationFileName, Gestione_ToolTip(TipoTestoToolTip, LinguaCorrente, ECT_Macchina, "EXTERNALAPPLICATIONFILENAME_HDR", Nothing))
-                    ToolTip1.SetToolTip(ExternalApplicationParameters, Gestione_ToolTip(TipoTestoToolTip, LinguaCorrente, ECT_Macchina, "EXTERNALAPPLICATIONPARAMETERS_HDR", Nothing))
+                    ToolTip1.SetToolTip(ExternalApplicationFileName, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "EXTERNALAPPLICATIONFILENAME_HDR", Nothing))
+                    ToolTip1.SetToolTip(ExternalApplicationParameters, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "EXTERNALAPPLICATIONPARAMETERS_HDR", Nothing))
 
                     ' Only the first NK_layout row, at height 40, stays visible. Rows 1 and 2 are
                     ' collapsed.
@@ -151,8 +151,8 @@ Partial Public Class Memory_Control
                     ExternalApplicationLayout.Visible = True
                     ExternalApplicationParametersLayout.Visible = True
 
-                    ToolTip1.SetToolTip(ExternalApplicationFileName, Gestione_ToolTip(TipoTestoToolTip, LinguaCorrente, ECT_Macchina, "EXTERNALAPPLICATIONFILENAME", Nothing))
-                    ToolTip1.SetToolTip(ExternalApplicationParameters, Gestione_ToolTip(TipoTestoToolTip, LinguaCorrente, ECT_Macchina, "EXTERNALAPPLICATIONPARAMETERS", Nothing))
+                    ToolTip1.SetToolTip(ExternalApplicationFileName, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "EXTERNALAPPLICATIONFILENAME", Nothing))
+                    ToolTip1.SetToolTip(ExternalApplicationParameters, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "EXTERNALAPPLICATIONPARAMETERS", Nothing))
 
                     ' IAV_EES25 reuses NKPanel for the external application boxes. It hides the NK
                     ' variable rows and fills the panel with what remains.
@@ -337,61 +337,61 @@ Partial Public Class Memory_Control
         If DuranteInizializzazione Then Exit Sub
         ' Each text box below is wired the same way. KeyDown goes to ScatenaTimerNavigator,
         ' LostFocus to ForzaScatenaTimerNavigator and TextChanged to TextBoxTextChaged, all with
-        ' MemoryMapPrec and the "MemoryMap" table.
-        ScatenaTimerNavigator(CType(sender, TextBox), e, MemoryMapPrec, "MemoryMap")
+        ' Current_Memory_Pos and the "MemoryMap" table.
+        CommonModule1.TextBoxKeyDownHandler(CType(sender, TextBox), e, Current_Memory_Pos, "MemoryMap")
     End Sub
     Private Sub mSecPauseAfterACK_LostFocus(sender As Object, e As EventArgs) Handles mSecPauseAfterACK.LostFocus
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
-        ForzaScatenaTimerNavigator(CType(sender, TextBox), MemoryMapPrec, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
     Private Sub mSecPauseAfterACK_TextChanged(sender As Object, e As EventArgs) Handles mSecPauseAfterACK.TextChanged
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
-        TextBoxTextChaged(CType(sender, TextBox), MemoryMapPrec, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub IDBox_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles IDBox.KeyDown
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
-        ScatenaTimerNavigator(CType(sender, TextBox), e, MemoryMapPrec, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(sender, TextBox), e, Current_Memory_Pos, "MemoryMap")
     End Sub
     Private Sub IDBox_LostFocus(sender As Object, e As EventArgs) Handles IDBox.LostFocus
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
-        ForzaScatenaTimerNavigator(CType(sender, TextBox), MemoryMapPrec, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
     Private Sub IDBox_TextChanged(sender As Object, e As EventArgs) Handles IDBox.TextChanged
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
-        TextBoxTextChaged(CType(sender, TextBox), MemoryMapPrec, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub MemoryItemDescription_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles MemoryItemDescription.KeyDown
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
-        ScatenaTimerNavigator(CType(sender, TextBox), e, MemoryMapPrec, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(sender, TextBox), e, Current_Memory_Pos, "MemoryMap")
     End Sub
     Private Sub MemoryItemDescription_LostFocus(sender As Object, e As EventArgs) Handles MemoryItemDescription.LostFocus
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
-        ForzaScatenaTimerNavigator(CType(sender, TextBox), MemoryMapPrec, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
     Private Sub MemoryItemDescription_TextChanged(sender As Object, e As EventArgs) Handles MemoryItemDescription.TextChanged
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
-        TextBoxTextChaged(CType(sender, TextBox), MemoryMapPrec, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub ToDeviceViaBox_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles ToDeviceViaBox.KeyDown
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
-        ScatenaTimerNavigator(CType(sender, TextBox), e, MemoryMapPrec, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(sender, TextBox), e, Current_Memory_Pos, "MemoryMap")
     End Sub
     Private Sub ToDeviceViaBox_LostFocus(sender As Object, e As EventArgs) Handles ToDeviceViaBox.LostFocus
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
-        ForzaScatenaTimerNavigator(CType(sender, TextBox), MemoryMapPrec, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
     Private Sub ToDeviceViaBox_TextChanged(sender As Object, e As EventArgs) Handles ToDeviceViaBox.TextChanged
         If Not MMReadyToWork Then Exit Sub
@@ -400,72 +400,72 @@ Partial Public Class Memory_Control
         ' ForzaScatenaTimerNavigator. The text is also set in code by
         ' EvidenziaPannelloCorrispondenteATipoTrasmissione, so a protocol change reaches this path
         ' too.
-        ForzaScatenaTimerNavigator(CType(sender, TextBox), MemoryMapPrec, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub PacketPacketuSecInterval_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles PacketPacketuSecInterval.KeyDown
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
-        ScatenaTimerNavigator(CType(sender, TextBox), e, MemoryMapPrec, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(sender, TextBox), e, Current_Memory_Pos, "MemoryMap")
     End Sub
     Private Sub PacketPacketuSecInterval_LostFocus(sender As Object, e As EventArgs) Handles PacketPacketuSecInterval.LostFocus
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
-        ForzaScatenaTimerNavigator(CType(sender, TextBox), MemoryMapPrec, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
     Private Sub PacketPacketuSecInterval_TextChanged(sender As Object, e As EventArgs) Handles PacketPacketuSecInterval.TextChanged
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
-        TextBoxTextChaged(CType(sender, TextBox), MemoryMapPrec, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub TimeOutToCheckSum_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles TimeOutToCheckSum.KeyDown
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
-        ScatenaTimerNavigator(CType(sender, TextBox), e, MemoryMapPrec, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(sender, TextBox), e, Current_Memory_Pos, "MemoryMap")
     End Sub
     Private Sub TimeOutToCheckSum_LostFocus(sender As Object, e As EventArgs) Handles TimeOutToCheckSum.LostFocus
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
-        ForzaScatenaTimerNavigator(CType(sender, TextBox), MemoryMapPrec, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
     Private Sub TimeOutToCheckSum_TextChanged(sender As Object, e As EventArgs) Handles TimeOutToCheckSum.TextChanged
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
-        TextBoxTextChaged(CType(sender, TextBox), MemoryMapPrec, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
 
     Private Sub MaxSize_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MaxSize.KeyDown
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
-        ScatenaTimerNavigator(CType(sender, TextBox), e, MemoryMapPrec, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(sender, TextBox), e, Current_Memory_Pos, "MemoryMap")
     End Sub
     Private Sub MaxSize_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles MaxSize.LostFocus
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
-        ForzaScatenaTimerNavigator(CType(sender, TextBox), MemoryMapPrec, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
     Private Sub MaxSize_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MaxSize.TextChanged
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
-        TextBoxTextChaged(CType(sender, TextBox), MemoryMapPrec, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub TogetherWith_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TogetherWith.KeyDown
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
-        ScatenaTimerNavigator(CType(sender, TextBox), e, MemoryMapPrec, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(sender, TextBox), e, Current_Memory_Pos, "MemoryMap")
     End Sub
     Private Sub TogetherWith_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TogetherWith.LostFocus
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
-        ForzaScatenaTimerNavigator(CType(sender, TextBox), MemoryMapPrec, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
     Private Sub TogetherWith_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TogetherWith.TextChanged
         If Not MMReadyToWork Then Exit Sub
         If DuranteInizializzazione Then Exit Sub
-        TextBoxTextChaged(CType(sender, TextBox), MemoryMapPrec, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
 #End Region

@@ -18,7 +18,6 @@ Partial Public Class Memory_Control
 
 #Region "Variables"
 
-    Private MemoryMapIndex As Integer
 
 #End Region
 
@@ -27,113 +26,113 @@ Partial Public Class Memory_Control
     Private Sub FlashCodeStart_KeyDown(sender As System.Object, e As System.Windows.Forms.KeyEventArgs) Handles FlashCodeStart.KeyDown
         ' Every handler in this control starts with these two guards, so filling controls while
         ' event handling is off or the grid is locked is not counted as an edit.
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
         ' Text fields pass the same index and table name, so every edit here is tied to the
         ' MemoryMap table.
-        TextBoxKeyDown(CType(sender, TextBox), e, MemoryMapIndex, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(sender, TextBox), e, Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub FlashCodeStart_LostFocus(sender As System.Object, e As System.EventArgs) Handles FlashCodeStart.LostFocus
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
-        TextBoxLostFocus(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub FlashCodeStart_TextChanged(sender As System.Object, e As System.EventArgs) Handles FlashCodeStart.TextChanged
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
-        SetHasChanges(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub FlashCodeSize_KeyDown(sender As System.Object, e As System.Windows.Forms.KeyEventArgs) Handles FlashCodeSize.KeyDown
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
-        TextBoxKeyDown(CType(sender, TextBox), e, MemoryMapIndex, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(sender, TextBox), e, Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub FlashCodeSize_LostFocus(sender As System.Object, e As System.EventArgs) Handles FlashCodeSize.LostFocus
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
-        TextBoxLostFocus(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub FlashCodeSize_TextChanged(sender As System.Object, e As System.EventArgs) Handles FlashCodeSize.TextChanged
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
-        SetHasChanges(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub ByteUpdateDelay_KeyDown(sender As System.Object, e As System.Windows.Forms.KeyEventArgs) Handles ByteUpdateDelay.KeyDown
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
-        TextBoxKeyDown(CType(sender, TextBox), e, MemoryMapIndex, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(sender, TextBox), e, Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub ByteUpdateDelay_LostFocus(sender As System.Object, e As System.EventArgs) Handles ByteUpdateDelay.LostFocus
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
-        TextBoxLostFocus(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub ByteUpdateDelay_TextChanged(sender As System.Object, e As System.EventArgs) Handles ByteUpdateDelay.TextChanged
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
-        SetHasChanges(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub ByteUpdateDelay_PermanentWrite_KeyDown(sender As System.Object, e As System.Windows.Forms.KeyEventArgs) Handles ByteUpdateDelay_PermanentWrite.KeyDown
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
-        TextBoxKeyDown(CType(sender, TextBox), e, MemoryMapIndex, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(sender, TextBox), e, Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub ByteUpdateDelay_PermanentWrite_LostFocus(sender As System.Object, e As System.EventArgs) Handles ByteUpdateDelay_PermanentWrite.LostFocus
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
-        TextBoxLostFocus(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub ByteUpdateDelay_PermanentWrite_TextChanged(sender As System.Object, e As System.EventArgs) Handles ByteUpdateDelay_PermanentWrite.TextChanged
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
-        SetHasChanges(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub MaxDownloadBuffer_KeyDown(sender As System.Object, e As System.Windows.Forms.KeyEventArgs) Handles MaxDownloadBuffer.KeyDown
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
-        TextBoxKeyDown(CType(sender, TextBox), e, MemoryMapIndex, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(sender, TextBox), e, Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub MaxDownloadBuffer_LostFocus(sender As System.Object, e As System.EventArgs) Handles MaxDownloadBuffer.LostFocus
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
-        TextBoxLostFocus(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub MaxDownloadBuffer_TextChanged(sender As System.Object, e As System.EventArgs) Handles MaxDownloadBuffer.TextChanged
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
-        SetHasChanges(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub OutputMode_KeyDown(sender As System.Object, e As System.Windows.Forms.KeyEventArgs) Handles OutputMode.KeyDown
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
-        TextBoxKeyDown(CType(sender, TextBox), e, MemoryMapIndex, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(sender, TextBox), e, Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub OutputMode_LostFocus(sender As System.Object, e As System.EventArgs) Handles OutputMode.LostFocus
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
-        TextBoxLostFocus(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub OutputMode_TextChanged(sender As System.Object, e As System.EventArgs) Handles OutputMode.TextChanged
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
-        SetHasChanges(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
 #End Region
@@ -251,7 +250,7 @@ Partial Public Class Memory_Control
 #Region "MemoryMapGrid Events"
 
     Private Sub TestIdDevice_CheckStateChanged(sender As System.Object, e As System.EventArgs) Handles TestIdDevice.CheckStateChanged
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
         ' The navigator position is used directly as the row index, so the binding source must
         ' list MemoryMap rows in table order, without sorting or filtering.
@@ -263,12 +262,12 @@ Partial Public Class Memory_Control
             ' CBool(-1 * CheckState) gives True for Checked, and also for Indeterminate (-2);
             ' Unchecked gives False.
             DeviceDataSet.Tables("MemoryMap").Rows(Position).Item("TestIdDevice") = CBool(-1 * TestIdDevice.CheckState)
-            SetHasChanges()
+            SetChangedflag(True)
         End If
     End Sub
 
     Private Sub BindingNavigatorAddNewItem_Click(sender As System.Object, e As System.EventArgs) Handles BindingNavigatorAddNewItem.Click
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
         Dim NewRow As System.Data.DataRow
         NewRow = DeviceDataSet.Tables("MemoryMap").NewRow
@@ -280,14 +279,14 @@ Partial Public Class Memory_Control
         SetDirtyThings(False)
         ' The lock is requested before the record is loaded into the controls. The handlers here
         ' return early while myLockGrid is set.
-        SetLockGrid(True)
-        SetHasChanges()
+        myLockGrid = True
+        SetChangedflag(True)
         LeggiValoriRecordMemoryMap()
         VerificaVisibilityButtonsMemoryControl()
     End Sub
 
     Private Sub BindingNavigatorDeleteItem_Click(sender As System.Object, e As System.EventArgs) Handles BindingNavigatorDeleteItem.Click
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
         If MemoryMapNavigator.BindingSource.List.Count > 0 Then
             Dim rowV As DataRowView
@@ -298,8 +297,8 @@ Partial Public Class Memory_Control
             row.Delete()
             row.AcceptChanges()
             SetDirtyThings(False)
-            SetLockGrid(True)
-            SetHasChanges()
+            myLockGrid = True
+            SetChangedflag(True)
             LeggiValoriRecordMemoryMap()
         End If
         ' Hiding the tab also runs when the list was already empty and nothing was deleted.
@@ -313,22 +312,22 @@ Partial Public Class Memory_Control
 #Region "LearnDataGrid Events"
 
     Private Sub Comparison_CheckStateChanged(sender As System.Object, e As System.EventArgs) Handles Comparison.CheckStateChanged
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
         Dim Position As Integer = MemoryMapNavigator.BindingSource.Position
         If Math.Abs(CType(DeviceDataSet.Tables("MemoryMap").Rows(Position).Item("Comparison"), Integer)) <> Comparison.CheckState Then
             DeviceDataSet.Tables("MemoryMap").Rows(Position).Item("Comparison") = CBool(-1 * Comparison.CheckState)
-            SetHasChanges()
+            SetChangedflag(True)
         End If
     End Sub
 
     Private Sub LearnEnable_CheckStateChanged(sender As System.Object, e As System.EventArgs) Handles LearnEnable.CheckStateChanged
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
         Dim Position As Integer = MemoryMapNavigator.BindingSource.Position
         If Math.Abs(CType(DeviceDataSet.Tables("MemoryMap").Rows(Position).Item("LearnEnable"), Integer)) <> LearnEnable.CheckState Then
             DeviceDataSet.Tables("MemoryMap").Rows(Position).Item("LearnEnable") = CBool(-1 * LearnEnable.CheckState)
-            SetHasChanges()
+            SetChangedflag(True)
         End If
         ' Visibility is recomputed even when nothing was written, from the row value combined with
         ' VersioneEnabledLearn.
@@ -336,7 +335,7 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub LearnDataGrid_CellEndEdit(sender As System.Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles LearnDataGrid.CellEndEdit
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
         Dim Position As Integer = MemoryMapNavigator.BindingSource.Position
         Dim r As DataRow = DeviceDataSet.Tables("MemoryMap").Rows(Position)
@@ -345,7 +344,7 @@ Partial Public Class Memory_Control
             ' The learn grid edits only its first row, and the column Name must match a MemoryMap
             ' column.
             DeviceDataSet.Tables("MemoryMap").Rows(Position).Item(fieldname) = LearnDataGrid.Rows(0).Cells(e.ColumnIndex).Value
-            SetHasChanges()
+            SetChangedflag(True)
         Catch
             SuperDebugPrint("catch")
             LearnDataGrid.Rows(0).Cells(e.ColumnIndex).Value = DeviceDataSet.Tables("MemoryMap").Rows(Position).Item(fieldname)
@@ -375,7 +374,7 @@ Partial Public Class Memory_Control
     End Sub
 
     Public Sub VerificaCorrettezzaIndirizzo(sender As Object)
-        If Not Module1.AbilitaGestioneEventi Then Exit Sub
+        If Not MMReadyToWork Then Exit Sub
         If myLockGrid Then Exit Sub
         Dim txt As String = CType(sender, TextBox).Text
         Dim IsMemMap As Boolean = False
@@ -442,7 +441,7 @@ Partial Public Class Memory_Control
             CType(sender, TextBox).BackColor = Color.White
             ' Only text that passes the check records a change here. Invalid text is colored and
             ' not recorded.
-            SetHasChanges(CType(sender, TextBox), MemoryMapIndex, "MemoryMap")
+            CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
         End If
     End Sub
 

@@ -10,7 +10,6 @@ Partial Public Class Memory_Control
     Private ToolTipControlli As ToolTip
 
     'progressivo Memory Expert Page
-    Private ProgressivoPagina As Integer
 
     ''' <summary>
     ''' Colours an S-record address or size box. An empty box is red only while another of
@@ -34,13 +33,13 @@ Partial Public Class Memory_Control
             Else
                 CType(sender, TextBox).BackColor = Color.White
             End If
-            VerificaColoreCampo(CType(sender, TextBox), ProgressivoPagina, "MemoryMap")
+            CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
         Else
             If Not ValidEsa3OD(testo) Then
                 CType(sender, TextBox).BackColor = Color.Red
             Else
                 CType(sender, TextBox).BackColor = Color.White
-                VerificaColoreCampo(CType(sender, TextBox), ProgressivoPagina, "MemoryMap")
+                CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
             End If
         End If
     End Sub
@@ -78,7 +77,7 @@ Partial Public Class Memory_Control
             End If
         Else
             CType(sender, TextBox).BackColor = Color.White
-            VerificaColoreCampo(CType(sender, TextBox), ProgressivoPagina, "MemoryMap")
+            CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), Current_Memory_Pos, "MemoryMap")
         End If
     End Sub
 
@@ -109,7 +108,7 @@ Partial Public Class Memory_Control
         If TxRx_Mode = True Then
             Exit Sub
         End If
-        SwapCtrlStatement_KeyDown(CType(e, TextBox), m, ProgressivoPagina, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, Current_Memory_Pos, "MemoryMap")
         ' Each key in a base field re-evaluates the fields that depend on the start address. This
         ' is done for both the normal and the permanent-write group.
         VerificaAbilitazioneCampiSubordinatiAStartAddress()
@@ -122,7 +121,7 @@ Partial Public Class Memory_Control
         If TxRx_Mode = True Then
             Exit Sub
         End If
-        SwapCtrlStatement_KeyDown(CType(e, TextBox), m, ProgressivoPagina, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, Current_Memory_Pos, "MemoryMap")
     End Sub
     Private Sub VerificaDigitazioneCampiSRecord_KeyDown(e As Object, m As KeyEventArgs)
         If blnFinestraMostrata = False Then
@@ -131,7 +130,7 @@ Partial Public Class Memory_Control
         If TxRx_Mode = True Then
             Exit Sub
         End If
-        SwapCtrlStatement_KeyDown(CType(e, TextBox), m, ProgressivoPagina, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, Current_Memory_Pos, "MemoryMap")
     End Sub
     Private Sub VerificaDigitazioneCampiDecimali_KeyDown(e As Object, m As KeyEventArgs)
         If blnFinestraMostrata = False Then
@@ -140,7 +139,7 @@ Partial Public Class Memory_Control
         If TxRx_Mode = True Then
             Exit Sub
         End If
-        SwapCtrlStatement_KeyDown(CType(e, TextBox), m, ProgressivoPagina, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, Current_Memory_Pos, "MemoryMap")
     End Sub
     ''' <summary>
     ''' Converts the box value when it is double-clicked, only while featureConf is set. Boxes whose
@@ -222,7 +221,7 @@ Partial Public Class Memory_Control
         If TxRx_Mode = True Then
             Exit Sub
         End If
-        CheckDescriptorAddressTextBoxForeColor(CType(e, TextBox), ProgressivoPagina, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
         VerificaAbilitazioneCampiSubordinatiAStartAddress()
         VerificaAbilitazioneCampiSubordinatiAStartAddress_PermanentWrite()
     End Sub
@@ -233,7 +232,7 @@ Partial Public Class Memory_Control
         If TxRx_Mode = True Then
             Exit Sub
         End If
-        CheckDescriptorAddressTextBoxForeColor(CType(e, TextBox), ProgressivoPagina, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
     Private Sub SRecordMaxSize_EvidenziaNome_LostFocus(e As Object, m As EventArgs)
         If blnFinestraMostrata = False Then
@@ -242,7 +241,7 @@ Partial Public Class Memory_Control
         If TxRx_Mode = True Then
             Exit Sub
         End If
-        CheckDescriptorAddressTextBoxForeColor(CType(e, TextBox), ProgressivoPagina, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
     Private Sub SRecordFill_EvidenziaNome_LostFocus(e As Object, m As EventArgs)
         If blnFinestraMostrata = False Then
@@ -251,7 +250,7 @@ Partial Public Class Memory_Control
         If TxRx_Mode = True Then
             Exit Sub
         End If
-        CheckDescriptorAddressTextBoxForeColor(CType(e, TextBox), ProgressivoPagina, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
 
@@ -274,8 +273,8 @@ Partial Public Class Memory_Control
         AddHandler XAV_SizeBox_PermanentWrite.TextChanged, AddressOf VerificaCampiBase_TextChanged
         AddHandler XAV_PageSizeValue_PermanentWrite.TextChanged, AddressOf VerificaCampiBase_TextChanged
         AddHandler XA_ShutDownTimeAddressBox.TextChanged, AddressOf VerificaCampiBase_TextChanged
-        AddHandler SRecordStartAddress.TextChanged, AddressOf SRecordStartAddress_TextChanged
-        AddHandler SRecordMaxSize.TextChanged, AddressOf SRecordMaxSize_TextChanged
+        AddHandler SRecordStartAddress.TextChanged, AddressOf SRecordMaxSize_Changed
+        AddHandler SRecordMaxSize.TextChanged, AddressOf SRecordMaxSize_Changed
         AddHandler SRecordFill.TextChanged, AddressOf SRecordFill_TextChanged
 
         AddHandler XA_FlashStartAddress.LostFocus, AddressOf XA_FlashStartAddress_EvidenziaNome_LostFocus
@@ -321,7 +320,7 @@ Partial Public Class Memory_Control
 
         '---------------------------------------------
         '---SETTO TUTTE LE LABELS E GLI ALTRI CONTROL
-        Carico_lingua_form(FrmGestore.CurrentXMLDocument, FrmGestore.strMyLanguage, Me, "frmDeviceEditor")
+        Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, "frmDeviceEditor")
         '---------------------------------------------
         ToolTipControlli = New ToolTip With {
             .AutoPopDelay = 5000,
@@ -371,14 +370,14 @@ Partial Public Class Memory_Control
         ToolTipControlli.SetToolTip(
             FlashCodeStart,
             Gestione_ToolTip _
-                (FrmGestore.CurrentXMLDocument, FrmGestore.strModelDatabase, FrmGestore.strMyLanguage,
+                (SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel,
                  "OLNYDECIMAL")
         )
 
         ToolTipControlli.SetToolTip(
             FlashCodeSize,
             Gestione_ToolTip _
-                (FrmGestore.CurrentXMLDocument, FrmGestore.strModelDatabase, FrmGestore.strMyLanguage,
+                (SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel,
                  "OLNYDECIMAL")
         )
 
@@ -386,21 +385,34 @@ Partial Public Class Memory_Control
         ToolTipControlli.SetToolTip(
             IDBox,
             Gestione_ToolTip _
-                (FrmGestore.CurrentXMLDocument, FrmGestore.strModelDatabase, FrmGestore.strMyLanguage,
+                (SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel,
                  "EXTENSION")
         )
 
 
         ' Set after Carico_lingua_form, so these tab titles replace anything it assigned to them.
-        MainTab.Text = FrmGestore.CurrentXMLDocument.Read_Element("frmDeviceEditor", "FRAME_MM_MAIN")
-        FlashingTab.Text = FrmGestore.CurrentXMLDocument.Read_Element("frmDeviceEditor", "FRAME_MM_FLASHING")
+        MainTab.Text = GetLangItem("frmDeviceEditor", "FRAME_MM_MAIN")
+        FlashingTab.Text = GetLangItem("frmDeviceEditor", "FRAME_MM_FLASHING")
         CalibrationEditingTab.Text =
-            FrmGestore.CurrentXMLDocument.Read_Element("frmDeviceEditor", "FRAME_MM_CALIBRATIONMAMAGEMENT")
+            GetLangItem("frmDeviceEditor", "FRAME_MM_CALIBRATIONMAMAGEMENT")
         MMainCalibrationParametersTab.Text =
-            FrmGestore.CurrentXMLDocument.Read_Element("frmDeviceEditor", "FRAME_MM_MAINCALIBRATIONPARAMETERS")
-        MSRecordTab.Text = FrmGestore.CurrentXMLDocument.Read_Element("frmDeviceEditor", "FRAME_MM_SRecord")
+            GetLangItem("frmDeviceEditor", "FRAME_MM_MAINCALIBRATIONPARAMETERS")
+        MSRecordTab.Text = GetLangItem("frmDeviceEditor", "FRAME_MM_SRecord")
 
+        ' From here on the panel's handlers store what is typed.
+        MMReadyToWork = True
+        blnFinestraMostrata = True
     End Sub
+
+    Private Sub VerificaCampiBase_TextChanged(sender As Object, e As EventArgs)
+        VerificaCorrettezzaIndirizzo(sender)
+    End Sub
+
+    ''' <summary>Sets the panel's initializing flag (its handlers store nothing meanwhile); returns the one before.</summary>
+    Private Function SetMemoryInitializing(ByVal valore As Boolean) As Boolean
+        SetMemoryInitializing = DuranteInizializzazione
+        DuranteInizializzazione = valore
+    End Function
 
     ''' <summary>
     ''' Shows this control's text from ToolTipControlli for 30 seconds. GetToolTip gives an empty
@@ -460,11 +472,11 @@ Partial Public Class Memory_Control
         TempRow = MemoryMapNavigator.BindingSource.Position
         ' The row is written and the exit button enabled only when the stored value differs.
         ' Setting Checked to the value already stored marks nothing as changed.
-        If CBool(FrmGestore.m_Dataset.Tables("MemoryMap").Rows(TempRow)("ReadableByApplication")) <>
+        If CBool(DeviceDataSet.Tables("MemoryMap").Rows(TempRow)("ReadableByApplication")) <>
            ReadableByApplicationCheck.Checked Then
-            FrmGestore.m_Dataset.Tables("MemoryMap").Rows(TempRow)("ReadableByApplication") =
+            DeviceDataSet.Tables("MemoryMap").Rows(TempRow)("ReadableByApplication") =
                 ReadableByApplicationCheck.Checked
-            Abilita_bottone_uscita()
+            SetChangedflag(True)
         End If
         ' The address group is shown only while the flag is on. This runs on every pass, even when
         ' the row was not written.
@@ -480,7 +492,7 @@ Partial Public Class Memory_Control
         If TxRx_Mode = True Then
             Exit Sub
         End If
-        SwapCtrlStatement_KeyDown(CType(e, TextBox), m, ProgressivoPagina, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub MaxShutDownTime_LostFocus(e As Object, m As EventArgs) Handles MaxShutDownTime.LostFocus
@@ -490,7 +502,7 @@ Partial Public Class Memory_Control
         If TxRx_Mode = True Then
             Exit Sub
         End If
-        CheckDescriptorAddressTextBoxForeColor(CType(e, TextBox), ProgressivoPagina, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     ''' <summary>
@@ -503,7 +515,7 @@ Partial Public Class Memory_Control
         If TxRx_Mode = True Then
             Exit Sub
         End If
-        VerificaColoreCampo(CType(e, TextBox), ProgressivoPagina, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
     Private Sub G1ScalingShutDownTime_KeyDown(e As Object, m As KeyEventArgs) Handles G1ScalingShutDownTime.KeyDown
         If blnFinestraMostrata = False Then
@@ -512,7 +524,7 @@ Partial Public Class Memory_Control
         If TxRx_Mode = True Then
             Exit Sub
         End If
-        SwapCtrlStatement_KeyDown(CType(e, TextBox), m, ProgressivoPagina, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub G1ScalingShutDownTime_LostFocus(e As Object, m As EventArgs) Handles G1ScalingShutDownTime.LostFocus
@@ -522,7 +534,7 @@ Partial Public Class Memory_Control
         If TxRx_Mode = True Then
             Exit Sub
         End If
-        CheckDescriptorAddressTextBoxForeColor(CType(e, TextBox), ProgressivoPagina, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     ''' <summary>
@@ -535,7 +547,7 @@ Partial Public Class Memory_Control
         If TxRx_Mode = True Then
             Exit Sub
         End If
-        VerificaColoreCampo(CType(e, TextBox), ProgressivoPagina, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
 End Class

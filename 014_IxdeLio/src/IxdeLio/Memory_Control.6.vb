@@ -17,126 +17,125 @@ Namespace IxdeLio
 Partial Public Class Memory_Control
     Inherits System.Windows.Forms.UserControl
 
-    Private CurrentRecordIndex As Integer
 
     Private Sub G2ScalingShutDownTime_KeyDown(ByVal e As Object, ByVal m As System.Windows.Forms.KeyEventArgs) Handles G2ScalingShutDownTime.KeyDown
         ' Nothing is stored or flagged before the application is ready or while vLockSuMod is set.
         ' The same two guards open every handler in this control.
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
         ' The shared handler receives the table name, so each field is stored in the MemoryMap
         ' table.
-        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub G2ScalingShutDownTime_LostFocus(ByVal e As Object, ByVal m As System.EventArgs) Handles G2ScalingShutDownTime.LostFocus
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
-        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub G2ScalingShutDownTime_TextChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles G2ScalingShutDownTime.TextChanged
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
-        CommonModule1.TextBoxTextChangedHandler(CType(e, TextBox), CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub O1ScalingShutDownTime_KeyDown(ByVal e As Object, ByVal m As System.Windows.Forms.KeyEventArgs) Handles O1ScalingShutDownTime.KeyDown
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
-        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub O1ScalingShutDownTime_LostFocus(ByVal e As Object, ByVal m As System.EventArgs) Handles O1ScalingShutDownTime.LostFocus
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
-        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub O1ScalingShutDownTime_TextChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles O1ScalingShutDownTime.TextChanged
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
-        CommonModule1.TextBoxTextChangedHandler(CType(e, TextBox), CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub O2ScalingShutDownTime_KeyDown(ByVal e As Object, ByVal m As System.Windows.Forms.KeyEventArgs) Handles O2ScalingShutDownTime.KeyDown
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
-        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub O2ScalingShutDownTime_LostFocus(ByVal e As Object, ByVal m As System.EventArgs) Handles O2ScalingShutDownTime.LostFocus
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
-        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub O2ScalingShutDownTime_TextChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles O2ScalingShutDownTime.TextChanged
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
-        CommonModule1.TextBoxTextChangedHandler(CType(e, TextBox), CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub ManualOffOn_CheckedChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles ManualOffOn.CheckedChanged
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
@@ -148,80 +147,80 @@ Partial Public Class Memory_Control
             ' Writes 0 or 1 and raises CHANGE_DETECTED only when the stored flag differs from the
             ' box. A no-op toggle never marks the device as changed.
             DeviceDataSet.Tables("MemoryMap").Rows(currIndex)("ManualOffOn") = MathModule.BoolToInt01(ManualOffOn.Checked)
-            CHANGE_DETECTED()
+            SetChangedflag(True)
         End If
     End Sub
 
     Private Sub AllowRetry_CheckedChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles AllowRetry.CheckedChanged
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
         Dim currIndex As Integer = MemoryMapNavigator.BindingSource.Position
         If Math.Abs(CInt(DeviceDataSet.Tables("MemoryMap").Rows(currIndex)("AllowRetry"))) <> MathModule.BoolToInt01(AllowRetry.Checked) Then
             DeviceDataSet.Tables("MemoryMap").Rows(currIndex)("AllowRetry") = MathModule.BoolToInt01(AllowRetry.Checked)
-            CHANGE_DETECTED()
+            SetChangedflag(True)
         End If
     End Sub
 
     Private Sub TestIdDevice_CheckedChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles TestIdDevice.CheckedChanged
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
         Dim currIndex As Integer = MemoryMapNavigator.BindingSource.Position
         If Math.Abs(CInt(DeviceDataSet.Tables("MemoryMap").Rows(currIndex)("TestIdDevice"))) <> MathModule.BoolToInt01(TestIdDevice.Checked) Then
             DeviceDataSet.Tables("MemoryMap").Rows(currIndex)("TestIdDevice") = MathModule.BoolToInt01(TestIdDevice.Checked)
-            CHANGE_DETECTED()
+            SetChangedflag(True)
         End If
     End Sub
 
     Private Sub EditableBox_CheckedChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles EditableBox.CheckedChanged
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
         Dim currIndex As Integer = MemoryMapNavigator.BindingSource.Position
         If Math.Abs(CInt(DeviceDataSet.Tables("MemoryMap").Rows(currIndex)("Editable"))) <> MathModule.BoolToInt01(EditableBox.Checked) Then
             DeviceDataSet.Tables("MemoryMap").Rows(currIndex)("Editable") = MathModule.BoolToInt01(EditableBox.Checked)
-            CHANGE_DETECTED()
+            SetChangedflag(True)
         End If
     End Sub
 
     Private Sub ReadOnlyBox_CheckedChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles ReadOnlyBox.CheckedChanged
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
         Dim currIndex As Integer = MemoryMapNavigator.BindingSource.Position
         If Math.Abs(CInt(DeviceDataSet.Tables("MemoryMap").Rows(currIndex)("ReadOnly"))) <> MathModule.BoolToInt01(ReadOnlyBox.Checked) Then
             DeviceDataSet.Tables("MemoryMap").Rows(currIndex)("ReadOnly") = MathModule.BoolToInt01(ReadOnlyBox.Checked)
-            CHANGE_DETECTED()
+            SetChangedflag(True)
         End If
     End Sub
 
     Private Sub Memory_Control_VisibleChanged(ByVal e As Object, ByVal m As System.EventArgs)
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
@@ -233,11 +232,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub Memory_Control_Load(ByVal e As Object, ByVal m As System.EventArgs)
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
@@ -284,39 +283,39 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub ExternalApplicationFileName_KeyDown(ByVal e As Object, ByVal m As System.Windows.Forms.KeyEventArgs) Handles ExternalApplicationFileName.KeyDown
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
-        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub ExternalApplicationFileName_LostFocus(ByVal e As Object, ByVal m As System.EventArgs) Handles ExternalApplicationFileName.LostFocus
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
-        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub ExternalApplicationFileName_TextChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles ExternalApplicationFileName.TextChanged
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
-        CommonModule1.TextBoxTextChangedHandler(CType(e, TextBox), CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
         ' Runs after the text has been handed to the shared handler, so the colour and the
         ' parameters box follow every edit.
         VerificaNomeFileEParametri()
@@ -354,47 +353,47 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub ExternalApplicationParameters_KeyDown(ByVal e As Object, ByVal m As System.Windows.Forms.KeyEventArgs) Handles ExternalApplicationParameters.KeyDown
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
-        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub ExternalApplicationParameters_LostFocus(ByVal e As Object, ByVal m As System.EventArgs) Handles ExternalApplicationParameters.LostFocus
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
-        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub ExternalApplicationParameters_TextChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles ExternalApplicationParameters.TextChanged
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
-        CommonModule1.TextBoxTextChangedHandler(CType(e, TextBox), CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub LoadExternalApplication(ByVal e As Object, ByVal m As System.EventArgs) Handles BrowseExternalApplicationFile.Click
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
@@ -439,11 +438,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub VerificaSeCreareAutomaticaS19(ByVal e As Object, ByVal m As System.EventArgs) Handles AutomaticallyCreateS19CopyOfHdrCptFile.CheckedChanged
-        If Not StartupModule.ApplicationReady Then
+        If Not MMReadyToWork Then
             Exit Sub
         End If
 
-        If CommonModule1.vLockSuMod = True Then
+        If DuranteInizializzazione = True Then
             Exit Sub
         End If
 
@@ -472,7 +471,7 @@ Partial Public Class Memory_Control
                     ' Only this flag also calls Settaggio_cambiamento_data_source, because this
                     ' path can add a column to the table.
                     Settaggio_cambiamento_data_source(True)
-                    CHANGE_DETECTED()
+                    SetChangedflag(True)
 
                 End If
             End If
