@@ -21,11 +21,11 @@ Partial Public Class Memory_Control
     Private Sub G2ScalingShutDownTime_KeyDown(ByVal e As Object, ByVal m As System.Windows.Forms.KeyEventArgs) Handles G2ScalingShutDownTime.KeyDown
         ' Nothing is stored or flagged before the application is ready or while vLockSuMod is set.
         ' The same two guards open every handler in this control.
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
@@ -35,11 +35,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub G2ScalingShutDownTime_LostFocus(ByVal e As Object, ByVal m As System.EventArgs) Handles G2ScalingShutDownTime.LostFocus
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
@@ -47,11 +47,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub G2ScalingShutDownTime_TextChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles G2ScalingShutDownTime.TextChanged
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
@@ -59,11 +59,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub O1ScalingShutDownTime_KeyDown(ByVal e As Object, ByVal m As System.Windows.Forms.KeyEventArgs) Handles O1ScalingShutDownTime.KeyDown
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
@@ -71,11 +71,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub O1ScalingShutDownTime_LostFocus(ByVal e As Object, ByVal m As System.EventArgs) Handles O1ScalingShutDownTime.LostFocus
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
@@ -83,11 +83,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub O1ScalingShutDownTime_TextChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles O1ScalingShutDownTime.TextChanged
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
@@ -95,11 +95,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub O2ScalingShutDownTime_KeyDown(ByVal e As Object, ByVal m As System.Windows.Forms.KeyEventArgs) Handles O2ScalingShutDownTime.KeyDown
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
@@ -107,11 +107,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub O2ScalingShutDownTime_LostFocus(ByVal e As Object, ByVal m As System.EventArgs) Handles O2ScalingShutDownTime.LostFocus
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
@@ -119,11 +119,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub O2ScalingShutDownTime_TextChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles O2ScalingShutDownTime.TextChanged
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
@@ -131,11 +131,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub ManualOffOn_CheckedChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles ManualOffOn.CheckedChanged
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
@@ -152,11 +152,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub AllowRetry_CheckedChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles AllowRetry.CheckedChanged
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
@@ -168,11 +168,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub TestIdDevice_CheckedChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles TestIdDevice.CheckedChanged
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
@@ -184,11 +184,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub EditableBox_CheckedChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles EditableBox.CheckedChanged
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
@@ -200,11 +200,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub ReadOnlyBox_CheckedChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles ReadOnlyBox.CheckedChanged
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
@@ -216,11 +216,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub Memory_Control_VisibleChanged(ByVal e As Object, ByVal m As System.EventArgs)
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
@@ -232,11 +232,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub Memory_Control_Load(ByVal e As Object, ByVal m As System.EventArgs)
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
@@ -283,11 +283,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub ExternalApplicationFileName_KeyDown(ByVal e As Object, ByVal m As System.Windows.Forms.KeyEventArgs) Handles ExternalApplicationFileName.KeyDown
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
@@ -295,11 +295,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub ExternalApplicationFileName_LostFocus(ByVal e As Object, ByVal m As System.EventArgs) Handles ExternalApplicationFileName.LostFocus
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
@@ -307,11 +307,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub ExternalApplicationFileName_TextChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles ExternalApplicationFileName.TextChanged
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
@@ -353,11 +353,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub ExternalApplicationParameters_KeyDown(ByVal e As Object, ByVal m As System.Windows.Forms.KeyEventArgs) Handles ExternalApplicationParameters.KeyDown
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
@@ -365,11 +365,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub ExternalApplicationParameters_LostFocus(ByVal e As Object, ByVal m As System.EventArgs) Handles ExternalApplicationParameters.LostFocus
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
@@ -377,11 +377,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub ExternalApplicationParameters_TextChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles ExternalApplicationParameters.TextChanged
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
@@ -389,11 +389,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub LoadExternalApplication(ByVal e As Object, ByVal m As System.EventArgs) Handles BrowseExternalApplicationFile.Click
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
@@ -438,11 +438,11 @@ Partial Public Class Memory_Control
     End Sub
 
     Private Sub VerificaSeCreareAutomaticaS19(ByVal e As Object, ByVal m As System.EventArgs) Handles AutomaticallyCreateS19CopyOfHdrCptFile.CheckedChanged
-        If Not MMReadyToWork Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
-        If DuranteInizializzazione = True Then
+        If CommonModule1.vLockSuMod = True Then
             Exit Sub
         End If
 
