@@ -17,7 +17,6 @@ Namespace IxdeLio
 Partial Public Class Memory_Control
     Inherits System.Windows.Forms.UserControl
 
-    Private CurrentRecordIndex As Integer
 
     Private Sub G2ScalingShutDownTime_KeyDown(ByVal e As Object, ByVal m As System.Windows.Forms.KeyEventArgs) Handles G2ScalingShutDownTime.KeyDown
         ' Nothing is stored or flagged before the application is ready or while vLockSuMod is set.
@@ -32,7 +31,7 @@ Partial Public Class Memory_Control
 
         ' The shared handler receives the table name, so each field is stored in the MemoryMap
         ' table.
-        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub G2ScalingShutDownTime_LostFocus(ByVal e As Object, ByVal m As System.EventArgs) Handles G2ScalingShutDownTime.LostFocus
@@ -44,7 +43,7 @@ Partial Public Class Memory_Control
             Exit Sub
         End If
 
-        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub G2ScalingShutDownTime_TextChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles G2ScalingShutDownTime.TextChanged
@@ -56,7 +55,7 @@ Partial Public Class Memory_Control
             Exit Sub
         End If
 
-        CommonModule1.TextBoxTextChangedHandler(CType(e, TextBox), CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub O1ScalingShutDownTime_KeyDown(ByVal e As Object, ByVal m As System.Windows.Forms.KeyEventArgs) Handles O1ScalingShutDownTime.KeyDown
@@ -68,7 +67,7 @@ Partial Public Class Memory_Control
             Exit Sub
         End If
 
-        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub O1ScalingShutDownTime_LostFocus(ByVal e As Object, ByVal m As System.EventArgs) Handles O1ScalingShutDownTime.LostFocus
@@ -80,7 +79,7 @@ Partial Public Class Memory_Control
             Exit Sub
         End If
 
-        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub O1ScalingShutDownTime_TextChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles O1ScalingShutDownTime.TextChanged
@@ -92,7 +91,7 @@ Partial Public Class Memory_Control
             Exit Sub
         End If
 
-        CommonModule1.TextBoxTextChangedHandler(CType(e, TextBox), CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub O2ScalingShutDownTime_KeyDown(ByVal e As Object, ByVal m As System.Windows.Forms.KeyEventArgs) Handles O2ScalingShutDownTime.KeyDown
@@ -104,7 +103,7 @@ Partial Public Class Memory_Control
             Exit Sub
         End If
 
-        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub O2ScalingShutDownTime_LostFocus(ByVal e As Object, ByVal m As System.EventArgs) Handles O2ScalingShutDownTime.LostFocus
@@ -116,7 +115,7 @@ Partial Public Class Memory_Control
             Exit Sub
         End If
 
-        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub O2ScalingShutDownTime_TextChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles O2ScalingShutDownTime.TextChanged
@@ -128,7 +127,7 @@ Partial Public Class Memory_Control
             Exit Sub
         End If
 
-        CommonModule1.TextBoxTextChangedHandler(CType(e, TextBox), CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub ManualOffOn_CheckedChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles ManualOffOn.CheckedChanged
@@ -148,7 +147,7 @@ Partial Public Class Memory_Control
             ' Writes 0 or 1 and raises CHANGE_DETECTED only when the stored flag differs from the
             ' box. A no-op toggle never marks the device as changed.
             DeviceDataSet.Tables("MemoryMap").Rows(currIndex)("ManualOffOn") = MathModule.BoolToInt01(ManualOffOn.Checked)
-            CHANGE_DETECTED()
+            SetChangedflag(True)
         End If
     End Sub
 
@@ -164,7 +163,7 @@ Partial Public Class Memory_Control
         Dim currIndex As Integer = MemoryMapNavigator.BindingSource.Position
         If Math.Abs(CInt(DeviceDataSet.Tables("MemoryMap").Rows(currIndex)("AllowRetry"))) <> MathModule.BoolToInt01(AllowRetry.Checked) Then
             DeviceDataSet.Tables("MemoryMap").Rows(currIndex)("AllowRetry") = MathModule.BoolToInt01(AllowRetry.Checked)
-            CHANGE_DETECTED()
+            SetChangedflag(True)
         End If
     End Sub
 
@@ -180,7 +179,7 @@ Partial Public Class Memory_Control
         Dim currIndex As Integer = MemoryMapNavigator.BindingSource.Position
         If Math.Abs(CInt(DeviceDataSet.Tables("MemoryMap").Rows(currIndex)("TestIdDevice"))) <> MathModule.BoolToInt01(TestIdDevice.Checked) Then
             DeviceDataSet.Tables("MemoryMap").Rows(currIndex)("TestIdDevice") = MathModule.BoolToInt01(TestIdDevice.Checked)
-            CHANGE_DETECTED()
+            SetChangedflag(True)
         End If
     End Sub
 
@@ -196,7 +195,7 @@ Partial Public Class Memory_Control
         Dim currIndex As Integer = MemoryMapNavigator.BindingSource.Position
         If Math.Abs(CInt(DeviceDataSet.Tables("MemoryMap").Rows(currIndex)("Editable"))) <> MathModule.BoolToInt01(EditableBox.Checked) Then
             DeviceDataSet.Tables("MemoryMap").Rows(currIndex)("Editable") = MathModule.BoolToInt01(EditableBox.Checked)
-            CHANGE_DETECTED()
+            SetChangedflag(True)
         End If
     End Sub
 
@@ -212,7 +211,7 @@ Partial Public Class Memory_Control
         Dim currIndex As Integer = MemoryMapNavigator.BindingSource.Position
         If Math.Abs(CInt(DeviceDataSet.Tables("MemoryMap").Rows(currIndex)("ReadOnly"))) <> MathModule.BoolToInt01(ReadOnlyBox.Checked) Then
             DeviceDataSet.Tables("MemoryMap").Rows(currIndex)("ReadOnly") = MathModule.BoolToInt01(ReadOnlyBox.Checked)
-            CHANGE_DETECTED()
+            SetChangedflag(True)
         End If
     End Sub
 
@@ -292,7 +291,7 @@ Partial Public Class Memory_Control
             Exit Sub
         End If
 
-        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub ExternalApplicationFileName_LostFocus(ByVal e As Object, ByVal m As System.EventArgs) Handles ExternalApplicationFileName.LostFocus
@@ -304,7 +303,7 @@ Partial Public Class Memory_Control
             Exit Sub
         End If
 
-        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub ExternalApplicationFileName_TextChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles ExternalApplicationFileName.TextChanged
@@ -316,7 +315,7 @@ Partial Public Class Memory_Control
             Exit Sub
         End If
 
-        CommonModule1.TextBoxTextChangedHandler(CType(e, TextBox), CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
         ' Runs after the text has been handed to the shared handler, so the colour and the
         ' parameters box follow every edit.
         VerificaNomeFileEParametri()
@@ -362,7 +361,7 @@ Partial Public Class Memory_Control
             Exit Sub
         End If
 
-        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxKeyDownHandler(CType(e, TextBox), m, Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub ExternalApplicationParameters_LostFocus(ByVal e As Object, ByVal m As System.EventArgs) Handles ExternalApplicationParameters.LostFocus
@@ -374,7 +373,7 @@ Partial Public Class Memory_Control
             Exit Sub
         End If
 
-        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxLostFocusHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub ExternalApplicationParameters_TextChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles ExternalApplicationParameters.TextChanged
@@ -386,7 +385,7 @@ Partial Public Class Memory_Control
             Exit Sub
         End If
 
-        CommonModule1.TextBoxTextChangedHandler(CType(e, TextBox), CurrentRecordIndex, "MemoryMap")
+        CommonModule1.TextBoxTextChangedHandler(CType(e, TextBox), Current_Memory_Pos, "MemoryMap")
     End Sub
 
     Private Sub LoadExternalApplication(ByVal e As Object, ByVal m As System.EventArgs) Handles BrowseExternalApplicationFile.Click
@@ -472,7 +471,7 @@ Partial Public Class Memory_Control
                     ' Only this flag also calls Settaggio_cambiamento_data_source, because this
                     ' path can add a column to the table.
                     Settaggio_cambiamento_data_source(True)
-                    CHANGE_DETECTED()
+                    SetChangedflag(True)
 
                 End If
             End If
