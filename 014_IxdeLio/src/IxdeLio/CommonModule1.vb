@@ -1,6 +1,6 @@
 Namespace IxdeLio
 ''' <summary>
-''' The editor panels' shared handling of their text boxes: each box is named after the column of the
+''' The editor panels' shared handling of their text boxes: each box's Tag (else its name) is the column of the
 ''' device table it edits (e.g. the MemoryMap row of the device), its text goes into that column when it
 ''' is left or Enter is pressed, and the window is then marked as edited. vLockSuMod stops the handlers
 ''' while the code itself fills the boxes.
@@ -33,20 +33,25 @@ Partial Module CommonModule1
         Return t.Rows(recordIndex)
     End Function
 
+    ''' <summary>The column a box edits: its Tag (the designer's and the panels' column name), else its name.</summary>
+    Private Function Colonna(ByVal box As TextBox) As String
+        Return If(TypeOf box.Tag Is String AndAlso CStr(box.Tag) <> "", CStr(box.Tag), box.Name)
+    End Function
+
     ''' <summary>While the text differs from the column's value the box shows it as changed.</summary>
     Public Sub TextBoxTextChangedHandler(ByVal box As TextBox, ByVal recordIndex As Integer, ByVal tableName As String)
         Dim row As DataRow = RigaDi(recordIndex, tableName)
-        If row Is Nothing OrElse Not row.Table.Columns.Contains(box.Name) Then Exit Sub
-        box.ForeColor = If(Convert.ToString(row(box.Name)) = box.Text, SystemColors.WindowText, Color.Blue)
+        If row Is Nothing OrElse Not row.Table.Columns.Contains(Colonna(box)) Then Exit Sub
+        box.ForeColor = If(Convert.ToString(row(Colonna(box))) = box.Text, SystemColors.WindowText, Color.Blue)
     End Sub
 
     ''' <summary>The text goes into the column named after the box; the window is marked as edited when it changed.</summary>
     Public Sub TextBoxLostFocusHandler(ByVal box As TextBox, ByVal recordIndex As Integer, ByVal tableName As String)
         Dim row As DataRow = RigaDi(recordIndex, tableName)
-        If row Is Nothing OrElse Not row.Table.Columns.Contains(box.Name) Then Exit Sub
+        If row Is Nothing OrElse Not row.Table.Columns.Contains(Colonna(box)) Then Exit Sub
         box.ForeColor = SystemColors.WindowText
-        If Convert.ToString(row(box.Name)) = box.Text Then Exit Sub
-        row(box.Name) = box.Text
+        If Convert.ToString(row(Colonna(box))) = box.Text Then Exit Sub
+        row(Colonna(box)) = box.Text
         SetChangedflag(True)
     End Sub
 
