@@ -24,11 +24,11 @@ Partial Friend Class frmDeviceEditor
 
         ' Values are compared after tolerant parsing, so two texts with the same number do not
         ' count as a change. The value is saved only while the box is white.
-        If ValTollerante_EsaDecSeparatori(GetDeviceParameter(DeviceDataSet, DeviceParameter.CanIDBaseToPC_App)) <> ValTollerante_EsaDecSeparatori(CanIDBaseToPC_App.Text) Then
+        If ValTollerante_EsaDecSeparatori(CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT3)) <> ValTollerante_EsaDecSeparatori(CanIDBaseToPC_App.Text) Then
             If CanIDBaseToPC_App.BackColor = Color.White Then
-                SetDeviceParameter(DeviceDataSet, DeviceParameter.CanIDBaseToPC_App, CanIDBaseToPC_App.Text)
+                CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT3) = CanIDBaseToPC_App.Text
                 SetDataGridSuArray(GridSuArray, False)
-                MarkDeviceModified()
+                SetChangedflag(True)
 
             End If
         End If
@@ -37,7 +37,7 @@ Partial Friend Class frmDeviceEditor
 
         ' The box is always refilled from the stored parameter. Text that was not saved is
         ' therefore replaced by the stored value.
-        CanIDBaseToPC_App.Text = GetDeviceParameter(DeviceDataSet, DeviceParameter.CanIDBaseToPC_App)
+        CanIDBaseToPC_App.Text = CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT3)
 
         UpdateCanIdFields(True)
 
@@ -52,11 +52,11 @@ Partial Friend Class frmDeviceEditor
         Dim ad As Boolean
 
         If IsElfOriented Then
-            s = DeviceDb.GetDevice_BaseIndex(CurrentDeviceIndex)
+            s = SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseIndex(extern_shared_IndiceDevice)
 
             ' Nothing changes when the base has more than one child. The message only offers OK in
             ' that case.
-            If DeviceDb.GetDevice_ChildrenCount(s) > 1 Then
+            If SharedVars.ECTDevicesXMLClassObj.GetDevice_ChildrenCount(s) > 1 Then
                 Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 55, Nothing)
 
             Else
@@ -68,32 +68,32 @@ Partial Friend Class frmDeviceEditor
 
                     ' The copy runs before the delete, so if the copy throws, the device file is
                     ' never removed. The copy overwrites any file already at the base path.
-                    System.IO.File.Copy(DeviceDb.GetDevice_PathAndCompleteName(CurrentDeviceIndex), DeviceDb.GetDevice_BaseFormFullPath_FromIndex(CurrentDeviceIndex), True)
-                    System.IO.File.Delete(DeviceDb.GetDevice_PathAndCompleteName(CurrentDeviceIndex))
+                    System.IO.File.Copy(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice), SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseFormFullPath_FromIndex(extern_shared_IndiceDevice), True)
+                    System.IO.File.Delete(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice))
 
                     DeviceDataSet.Tables("ELFData").Rows(0).Item("ELFName") = ""
                     DeviceDataSet.Tables("ELFData").Rows(0).Item("ELFDate") = ""
 
                     ResetElfData(True)
-                    DeviceDb.SetDtbElfEstName(DeviceDbConnection, CurrentDeviceIndex, "")
+                    SharedVars.ECTDevicesXMLClassObj.SetDtbElfEstName(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice, "")
                     SetDataGridSuArray(GridSuArray, ad)
-                    MarkDeviceModified()
+                    SetChangedflag(True)
                     ' Handlers stay off for the whole reload, so filling the controls from the
                     ' data does not run the edit handlers. They are switched back on only after
                     ' every view is loaded.
-                    EditorState.HandlersEnabled = False
+                    EventiAbilitati = False
 
                     SetEventsEnabled(False)
 
                     ' Any parsed ELF is disposed and replaced by a fresh instance. This keeps the
                     ' old file's data out of the reload.
                     If IsElfOriented Then
-                        If ElfFile IsNot Nothing Then
-                            ElfFile.Dispose()
-                            ElfFile = Nothing
+                        If ElfClassObject IsNot Nothing Then
+                            ElfClassObject.Dispose()
+                            ElfClassObject = Nothing
                         End If
 
-                        ElfFile = New ElfClass()
+                        ElfClassObject = New ElfClass()
 
                     End If
 
@@ -119,7 +119,7 @@ Partial Friend Class frmDeviceEditor
                     RefreshAddressFilters()
                     RefreshValidation()
                     RefreshTabs()
-                    EditorState.HandlersEnabled = True
+                    EventiAbilitati = True
 
                     SetEventsEnabled(True)
                     RefreshTitle()
@@ -148,17 +148,17 @@ Partial Friend Class frmDeviceEditor
             ag.Refresh()
             IsRebuilding = True
 
-            EditorState.HandlersEnabled = False
+            EventiAbilitati = False
 
             SetEventsEnabled(False)
 
             If IsElfOriented Then
-                If ElfFile IsNot Nothing Then
-                    ElfFile.Dispose()
-                    ElfFile = Nothing
+                If ElfClassObject IsNot Nothing Then
+                    ElfClassObject.Dispose()
+                    ElfClassObject = Nothing
                 End If
 
-                ElfFile = New ElfClass()
+                ElfClassObject = New ElfClass()
 
             End If
 
@@ -184,7 +184,7 @@ Partial Friend Class frmDeviceEditor
             RefreshAddressFilters()
             RefreshValidation()
             RefreshTabs()
-            EditorState.HandlersEnabled = True
+            EventiAbilitati = True
 
             SetEventsEnabled(True)
             RefreshTitle()
@@ -206,7 +206,7 @@ Partial Friend Class frmDeviceEditor
             kernelId = ValTollerante_EsaDecSeparatori(KernelIdBox.Text)
             ' A failure parsing the protocol type also turns the kernel box red, even when the
             ' kernel ID itself is valid.
-            parameterValue = ValTollerante_EsaDecSeparatori(GetDeviceParameter(DeviceDataSet, DeviceParameter.Microchip_ProtocolType))
+            parameterValue = ValTollerante_EsaDecSeparatori(CStr(DeviceSettingsList(DeviceKey).ProtocolType))
 
             KernelIdBox.BackColor = Color.White
 
@@ -260,7 +260,7 @@ Partial Friend Class frmDeviceEditor
 
 
         ' Encrypted devices hide the expert toggle and the save item whatever the mode is.
-        DeviceDb.GetDeviceIsEncrypted(CurrentDeviceIndex, encrypted, mi)
+        SharedVars.ECTDevicesXMLClassObj.GetDeviceIsEncrypted(extern_shared_IndiceDevice, encrypted, mi)
 
         ExpertMode.Visible = Not encrypted
         salvaToolStripMenuItem.Visible = Not encrypted
@@ -320,22 +320,22 @@ Partial Friend Class frmDeviceEditor
         CANFRAMEFORMATLIST_KER.Enabled = ExpertModeActive
 
         ' The type editor form can be Nothing, so it is checked before use.
-        If TypeEditorForm() IsNot Nothing Then
-            TypeEditorForm().TYPE_ADDRESS.Enabled = ExpertModeActive
-            TypeEditorForm().TYPE_VARIABLENAME.Enabled = ExpertModeActive
-            TypeEditorForm().TYPE_MAXSIZE.Enabled = ExpertModeActive
-            TypeEditorForm().CalibrationSizeCalculator.Enabled = ExpertModeActive
+        If GetTypesControl() IsNot Nothing Then
+            GetTypesControl().TYPE_ADDRESS.Enabled = ExpertModeActive
+            GetTypesControl().TYPE_VARIABLENAME.Enabled = ExpertModeActive
+            GetTypesControl().TYPE_MAXSIZE.Enabled = ExpertModeActive
+            GetTypesControl().CalibrationSizeCalculator.Enabled = ExpertModeActive
         End If
 
 
         ' Only the first control of each custom page is switched, so the page must hold at least
         ' one control.
-        If MainEditor.CustomTabPage1 IsNot Nothing Then
-            MainEditor.CustomTabPage1.Controls(0).Enabled = ExpertModeActive
+        If Me.CustomTabPage1 IsNot Nothing Then
+            Me.CustomTabPage1.Controls(0).Enabled = ExpertModeActive
         End If
 
-        If MainEditor.CustomTabPage2 IsNot Nothing Then
-            MainEditor.CustomTabPage2.Controls(0).Enabled = ExpertModeActive
+        If Me.CustomTabPage2 IsNot Nothing Then
+            Me.CustomTabPage2.Controls(0).Enabled = ExpertModeActive
         End If
 
 
@@ -344,7 +344,7 @@ Partial Friend Class frmDeviceEditor
     Private Sub ValuesBinding_Changed(ByVal e As Object, ByVal m As System.EventArgs)
         ' The editor is moved only while its navigator is enabled and the position lies inside the
         ' list, that is, Position < Count.
-        If ValuesEditor().Values_Navigator.Enabled And ValuesBinding().List.Count >= ValuesBinding().Position + 1 Then ValuesEditor().CambiaRecordSecco()
+        If GetCalibrationValuesControl().Values_Navigator.Enabled And GetCalibrationValuesControl().Values_Navigator.BindingSource.List.Count >= GetCalibrationValuesControl().Values_Navigator.BindingSource.Position + 1 Then GetCalibrationValuesControl().CambiaRecordSecco()
     End Sub
 
     Private Sub VariablesBinding_Changed(ByVal e As Object, ByVal m As System.EventArgs)

@@ -109,6 +109,14 @@ Partial Class frmDeviceEditor
     Private FeatureAddNewItem As Boolean
     Private FixedInternalNameModified As Boolean
     Private form_already_loaded As Boolean
+    Private FontScale As Single
+    Private BASE_24X24, BASE_BUTTONS, BASE_24X24B, BASE_32X32B As Single
+    Private Dat_calcolated2(6, 100) As Boolean
+    Private ImageListTabella As ImageList
+    Private PrintMemoryMap, PrintMemoryMap_KERNEL1 As Boolean
+    Private ChannelsHaveASAPName As Boolean
+    Private Select_TabPage_0_Signal As Boolean
+    Private version_exteneddevicedatabase As CalneZa.VersionModule.MyVersion
     Private IsElfOriented As Boolean
     Private LockEvents As Boolean
     Private UseElf As Boolean

@@ -66,10 +66,10 @@ Partial Friend Class frmDeviceEditor
         If DescAttuale <> ELFNameAttuale Then
             ' Single quotes are doubled so names containing them stay valid inside the
             ' DataTable.Select filter. The filter matches another row (ID differs from
-            ' CurrentElfDBIndex) of the same device with ChildrenCount -1 that already uses this
+            ' extern_shared_IndiceDevice) of the same device with ChildrenCount -1 that already uses this
             ' ELF name.
-            Dim SELECTION_STRING_ELF As String = "(DeviceName = '" & Replace(DeviceNameSorgente, "'", "''") & "') AND (ELFName = '" & Replace(ELFNameAttuale, "'", "''") & "')" & " AND (ChildrenCount = -1)" & " AND (ID <> " & Trim(Str(CurrentElfDBIndex)) & ")"
-            If SharedData.DevicesDataSet.Tables("Devices").Select(SELECTION_STRING_ELF).Length > 0 Then
+            Dim SELECTION_STRING_ELF As String = "(DeviceName = '" & Replace(DeviceNameSorgente, "'", "''") & "') AND (ELFName = '" & Replace(ELFNameAttuale, "'", "''") & "')" & " AND (ChildrenCount = -1)" & " AND (ID <> " & Trim(Str(extern_shared_IndiceDevice)) & ")"
+            If SharedVars.ECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Select(SELECTION_STRING_ELF).Length > 0 Then
                 Dim args(0) As String
                 args(0) = ""
                 Call ShowMessage(WarningTitle, _
@@ -115,11 +115,11 @@ Partial Friend Class frmDeviceEditor
             If SetActualElfFileName(ELFNameAttuale, True) Then
                 If DescAttuale <> ELFNameAttuale Then
                     DeviceDataSet.Tables("ELFData").Rows(0)("ELFName") = ELFNameAttuale
-                    Call SetCurrProjectModified(True)
+                    Call SetChangedflag(True)
                 End If
                 If DataAttuale <> DataCurrElf Then
                     DeviceDataSet.Tables("ELFData").Rows(0)("ELFDate") = DataFormattata(FileDateTime([ELFName]))
-                    Call SetCurrProjectModified(True)
+                    Call SetChangedflag(True)
                 End If
                 Call AggiornaUnitIndex(DeviceNameSorgente_UnitIndex, UnitIndexAggiornato)
 
@@ -149,29 +149,29 @@ Partial Friend Class frmDeviceEditor
                 ' block runs only when the name or date really changed.
                 If DescAttuale <> ELFNameAttuale Or DataAttuale <> DataCurrElf Then
                     '3) aggiornamento forzato descrizione su UnitInfoDataset
-                    Call SharedData.SetDtbDescription(ActiveRdmDevInterface, CurrentElfDBIndex, UnitList(DeviceNameSorgente_UnitIndex).SourceIDValue)
-                    Call SharedData.SetDtbElfEstName(ActiveRdmDevInterface, CurrentElfDBIndex, ELFNameAttuale)
+                    Call SharedVars.ECTDevicesXMLClassObj.SetDtbDescription(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice, UnitList(DeviceNameSorgente_UnitIndex).SourceIDValue)
+                    Call SharedVars.ECTDevicesXMLClassObj.SetDtbElfEstName(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice, ELFNameAttuale)
                     '4) aggiornamento descrizione su label apposita
                     DescrizioneDiTabCan.Text = UnitList(DeviceNameSorgente_UnitIndex).SourceIDValue
                     '5) invia in HW tale Desc x recupero in FW
                     Call SendSourceIDStringToDevice(UnitList(DeviceNameSorgente_UnitIndex).SourceIDValue)
-                    Call SharedData.SetDtbDescription(ActiveRdmDevInterface, CurrentElfDBIndex, UnitList(DeviceNameSorgente_UnitIndex).SourceIDValue)
+                    Call SharedVars.ECTDevicesXMLClassObj.SetDtbDescription(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice, UnitList(DeviceNameSorgente_UnitIndex).SourceIDValue)
                     Dim DeviceIsEncrypted As Boolean = False
                     Dim DeviceIsEncryptedRsa As Boolean
-                    SharedData.GetDeviceIsEncrypted(CurrentElfDBIndex, DeviceIsEncrypted, DeviceIsEncryptedRsa)
+                    SharedVars.ECTDevicesXMLClassObj.GetDeviceIsEncrypted(extern_shared_IndiceDevice, DeviceIsEncrypted, DeviceIsEncryptedRsa)
 
-                    SharedData.MyWriteXML_device_DeviceFileName(MainFrmObject, ActiveRdmDevInterface, DeviceDataSet, SharedData.GetDevice_PathAndCompleteName(CurrentElfDBIndex), SharedData.GetDevice_BaseNameFromDeviceDatabaseIndex(CurrentElfDBIndex), DeviceIsEncrypted, False, False, "", False, False)
+                    SharedVars.ECTDevicesXMLClassObj.MyWriteXML_device_DeviceFileName(Me, SharedVars.MyRemotableDatabaseManagementInterfaceObj, DeviceDataSet, SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice), SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseNameFromDeviceDatabaseIndex(extern_shared_IndiceDevice), DeviceIsEncrypted, False, False, "", False, False)
 
                     '6) SQL solo x Descrizione; riassegnare SOLO x solo x Descrizione 
-                    SharedData.LoadDeviceList(MainFrmObject, ActiveRdmDevInterface, ConnectionString, IxdeLio.EditorElaborazioneTabCanModule.GetELFCodesAndPaths(), False, False, DbAbsName)
-                    'ripristino CurrentElfDBIndex(geloso!!!)
-                    For k As Integer = 0 To SharedData.DevicesDataSet.Tables("Devices").Rows.Count - 1
-                        If UCase(CStr(SharedData.DevicesDataSet.Tables("Devices").Rows(k)("DeviceName"))) = DeviceNameSorgente Then
-                            If UCase(CStr(SharedData.DevicesDataSet.Tables("Devices").Rows(k)("ELFName"))) = ELFNameAttuale Then
-                                If CInt(SharedData.DevicesDataSet.Tables("Devices").Rows(k)("ChildrenCount")) < 0 Then
-                                    'aggiorna CurrentElfDBIndex e PathNameDeviceEditor
-                                    CurrentElfDBIndex = k
-                                    PathNameDeviceEditor = SharedData.GetDevice_PathAndCompleteName(k)
+                    SharedVars.ECTDevicesXMLClassObj.LoadDeviceList(Me, SharedVars.MyRemotableDatabaseManagementInterfaceObj, ConnectionString, IxdeLio.EditorElaborazioneTabCanModule.GetELFCodesAndPaths(), False, False, DbAbsName)
+                    'ripristino extern_shared_IndiceDevice(geloso!!!)
+                    For k As Integer = 0 To SharedVars.ECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows.Count - 1
+                        If UCase(CStr(SharedVars.ECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows(k)("DeviceName"))) = DeviceNameSorgente Then
+                            If UCase(CStr(SharedVars.ECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows(k)("ELFName"))) = ELFNameAttuale Then
+                                If CInt(SharedVars.ECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows(k)("ChildrenCount")) < 0 Then
+                                    'aggiorna extern_shared_IndiceDevice e PathNameDeviceEditor
+                                    extern_shared_IndiceDevice = k
+                                    PathNameDeviceEditor = SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(k)
                                     Exit For
                                 End If
                             End If
@@ -179,10 +179,10 @@ Partial Friend Class frmDeviceEditor
                     Next
                     ' The writes above count as saved, so the project is marked unchanged.
                     DeviceDataSet.AcceptChanges()
-                    Call SetCurrProjectModified(False)
+                    Call SetChangedflag(False)
 
                     '7) aggiornamento forzato DescToSHow
-                    Call SetTitle(ActiveRdmDevInterface, CurrentElfDBIndex)
+                    Call SetTitle(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice)
 
                     'aggiornamento Sourceid dopo cambio Label tab corrente
                     IxdeLio.EditorElaborazioneTabCanModule.DrawTabHead()
@@ -288,7 +288,7 @@ Partial Friend Class frmDeviceEditor
         '*** reset ClearAll(); rimanda AcceptChanges() e Dispose() ***
         DeviceDataSet.AcceptChanges()
         CurrProject.Dispose()
-        Call SetCurrProjectModified(False)
+        Call SetChangedflag(False)
         Call SendDebugMessage(3, "SAVESC2" & Str(My.Computer.Clock.TickCount / 1000))
 
         '***
@@ -323,7 +323,7 @@ Partial Friend Class frmDeviceEditor
         ' The flag is cleared after updating, so repeated events do not apply the same change
         ' again.
         If IxdeLio.EditorElaborazioneTabCanModule.ChannelItemChanged And Not FromHandlerNotOking Then
-            Channelsform().UpdateChannel(MainFrmObject)
+            Channelsform().UpdateChannel(Me)
             IxdeLio.EditorElaborazioneTabCanModule.ChannelItemChanged = False
         End If
     End Sub

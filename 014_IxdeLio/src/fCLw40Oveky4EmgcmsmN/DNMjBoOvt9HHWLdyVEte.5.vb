@@ -54,15 +54,15 @@ Partial Friend Class frmDeviceEditor
             ' never written to the dataset.
             If ProtocolTypeBox.BackColor = Color.White Then
                 DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("PhysicalLayer") = ValTollerante_EsaDecSeparatori((Me.ProtocolTypeBox.Text))
-                HKB(PrgProgrammerProject.ActualXmlEcu, LockEventsLocal)
-                MainKernelForm.UpdateXmlEcuFromDb()
+                CaricaDeviceSettings(LockEventsLocal)
+                CaricaDeviceSettings(False)
             End If
         End If
         ProtocolTypeBox.BackColor = Color.White
         ProtocolTypeBox.ForeColor = Color.Black
         ' Reloading from XmlEcu discards rejected input and shows the stored value. Setting Text
         ' raises TextChanged again, which recomputes both colours.
-        ProtocolTypeBox.Text = CStr(PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).ProtocolType)
+        ProtocolTypeBox.Text = CStr(DeviceSettingsList(DeviceKey).ProtocolType)
     End Sub
     Private Sub FrameDelayBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles FrameDelayBox.TextChanged
         If LockEvents = False Then Exit Sub
@@ -97,13 +97,13 @@ Partial Friend Class frmDeviceEditor
         If ValTollerante_EsaDecSeparatori(CStr(DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("FrameDelay"))) <> ValTollerante_EsaDecSeparatori((Me.FrameDelayBox.Text)) Then
             If FrameDelayBox.BackColor = Color.White Then
                 DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("FrameDelay") = ValTollerante_EsaDecSeparatori((Me.FrameDelayBox.Text))
-                HKB(PrgProgrammerProject.ActualXmlEcu, LockEventsLocal)
-                MainKernelForm.UpdateXmlEcuFromDb()
+                CaricaDeviceSettings(LockEventsLocal)
+                CaricaDeviceSettings(False)
             End If
         End If
         FrameDelayBox.BackColor = Color.White
         FrameDelayBox.ForeColor = Color.Black
-        FrameDelayBox.Text = CStr(PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).FrameDelay)
+        FrameDelayBox.Text = CStr(DeviceSettingsList(DeviceKey).FrameDelay)
     End Sub
     Private Sub EcuInfoBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles EcuInfoBox.TextChanged
         If LockEvents = False Then Exit Sub
@@ -139,13 +139,13 @@ Partial Friend Class frmDeviceEditor
                 DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("EcuInfo") = Me.EcuInfoBox.Text
                 ' EcuInfo is also written straight into XmlEcu, while the other two fields reach
                 ' it through HKB.
-                PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).EcuInfo = Me.EcuInfoBox.Text
-                MainKernelForm.UpdateXmlEcuFromDb()
+                DeviceSettingsList(DeviceKey).EcuInfo = Me.EcuInfoBox.Text
+                CaricaDeviceSettings(False)
             End If
         End If
         EcuInfoBox.BackColor = Color.White
         EcuInfoBox.ForeColor = Color.Black
-        Me.EcuInfoBox.Text = PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).EcuInfo
+        Me.EcuInfoBox.Text = DeviceSettingsList(DeviceKey).EcuInfo
         ' The reloaded value can itself exceed 32 characters, so the length check runs again after
         ' the reload.
         ValidaEcuInfo()
@@ -160,15 +160,15 @@ Partial Friend Class frmDeviceEditor
 
         ' The same button removes the header when NewKernel is True and adds one otherwise. Both
         ' paths ask first and do nothing unless the answer is Yes.
-        If PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).NewKernel = True Then
+        If DeviceSettingsList(DeviceKey).NewKernel = True Then
             If DeviceDataSet.Tables.Contains("PrgProgrammerHeader") Then
                 If GenericMessageDialog(HeaderDialogText, HeaderDialogTitle, ApplicationContainer, vbYesNo Or vbDefaultButton2, 7, Nothing) = vbYes Then
                     DeviceDataSet.Tables.Remove("PrgProgrammerHeader")
-                    HKB(PrgProgrammerProject.ActualXmlEcu, LockEventsLocal)
+                    CaricaDeviceSettings(LockEventsLocal)
                     RefreshKernelForm()
 
                     MainKernelForm.EnableAll(True)
-                    MainKernelForm.UpdateXmlEcuFromDb()
+                    CaricaDeviceSettings(False)
 
                 End If
             End If
@@ -211,16 +211,16 @@ Partial Friend Class frmDeviceEditor
 
                     ' KernelID is the header line's value minus 80. If ValEsa yields 81, KernelID
                     ' becomes 1. Results outside 1..255 leave the column at its default of 0.
-                    Dim KernelIdLocal As Integer = CInt(ValEsa(MainKernelForm.SkipLine(DeviceDataSet, MainKernelForm.HeaderLinePosition.KernelIdPosition)) - 80)
+                    Dim KernelIdLocal As Integer = CInt(ValEsa(CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT2)) - 80)
                     If KernelIdLocal > 0 And KernelIdLocal < 256 Then Table.Rows(0).Item("KernelID") = KernelIdLocal
                     ' The table is added only after its row is filled, so nothing sees it
                     ' half-built.
                     DeviceDataSet.Tables.Add(Table)
-                    HKB(PrgProgrammerProject.ActualXmlEcu, LockEventsLocal)
+                    CaricaDeviceSettings(LockEventsLocal)
                     RefreshKernelForm()
 
                     MainKernelForm.EnableAll(True)
-                    MainKernelForm.UpdateXmlEcuFromDb()
+                    CaricaDeviceSettings(False)
                 End If
             End If
         End If
@@ -230,7 +230,7 @@ Partial Friend Class frmDeviceEditor
     ''' selects index 0.
     ''' </summary>
     Sub RefreshKernelForm()
-        If PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).NewKernel = True Then
+        If DeviceSettingsList(DeviceKey).NewKernel = True Then
             KernelIdLabel.Visible = True
             KernelIdBox.Visible = True
             ProtocolTypeLabel.Visible = True
@@ -239,11 +239,11 @@ Partial Friend Class frmDeviceEditor
             FrameDelayBox.Visible = True
             EcuInfoBox.Visible = True
             EcuInfoLabel.Visible = True
-            KernelIdBox.Text = CStr(PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).KernelID)
+            KernelIdBox.Text = CStr(DeviceSettingsList(DeviceKey).KernelID)
             RefreshApplicationIdBox()
-            ProtocolTypeBox.Text = CStr(PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).ProtocolType)
-            FrameDelayBox.Text = CStr(PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).FrameDelay)
-            EcuInfoBox.Text = PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).EcuInfo
+            ProtocolTypeBox.Text = CStr(DeviceSettingsList(DeviceKey).ProtocolType)
+            FrameDelayBox.Text = CStr(DeviceSettingsList(DeviceKey).FrameDelay)
+            EcuInfoBox.Text = DeviceSettingsList(DeviceKey).EcuInfo
             ' The loaded description may be longer than 32 characters, so it is marked at once.
             ValidaEcuInfo()
             KernelCombo.SelectedIndex = 1
@@ -298,7 +298,7 @@ Partial Friend Class frmDeviceEditor
                         Completo = False
                     Else
                         CanID_int = CInt(ValTollerante_EsaDecSeparatori((Txt)))
-                        If PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).App_Extended_CAN_Id_Flag = True Then
+                        If DeviceSettingsList(DeviceKey).App_Extended_CAN_Id_Flag = True Then
                             EstrapolaDatiDaIdEstesoSingolo(CanID_int, ExtendedID, OwOOtgxiH42)
                             ' Extended ids are checked on the value EstrapolaDatiDaIdEstesoSingolo
                             ' puts in OwOOtgxiH42, which must not exceed 262143. The standard id

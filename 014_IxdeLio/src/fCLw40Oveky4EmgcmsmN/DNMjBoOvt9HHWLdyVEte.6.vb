@@ -38,11 +38,11 @@ Partial Friend Class frmDeviceEditor
             NewFileName = u7m9xa00ThIPqItsxYvl.oH50Qx5Eh6g(FileDate)
             ' The previous ElfClass is disposed before it is replaced, so only one instance is
             ' held at a time.
-            If NRu0U60KUZ4 IsNot Nothing Then
-                NRu0U60KUZ4.Dispose()
-                NRu0U60KUZ4 = Nothing
+            If ElfClassObject IsNot Nothing Then
+                ElfClassObject.Dispose()
+                ElfClassObject = Nothing
             End If
-            NRu0U60KUZ4 = New ElfClass
+            ElfClassObject = New ElfClass
             Dim CheckSumEnabled As Boolean = False
             Dim ElfEcuComp As Boolean = False
             Dim SelectedEcuComp As String = ""

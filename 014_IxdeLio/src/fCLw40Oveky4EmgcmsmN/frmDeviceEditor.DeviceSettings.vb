@@ -47,5 +47,20 @@ Partial Friend Class frmDeviceEditor
         DeviceProperties.Get_Properties_ByDeviceName(SharedVars.ECTDevicesXMLClassObj, ECTCommObj, New List(Of String), False, modified, False, False, DeviceDataSet, False, DeviceFileName, DeviceKey)
     End Sub
 
+    ''' <summary>The ELF file of name elfName: ELF\elfName.ELF in the devices' folder (the one holding the device's .DEV folder).</summary>
+    Public Function GetElfFullPath(ByVal elfName As String) As String
+        Dim devicesFolder As String = IO.Path.GetDirectoryName(IO.Path.GetDirectoryName(DeviceFileName))
+        Return devicesFolder & "\ELF\" & elfName & ".ELF"
+    End Function
+
+    ''' <summary>The version of the device file's database layout, from row 0 of its Version table.</summary>
+    Public Sub GetExtendedDeviceDatabaseVersion(ByRef version As CalneZa.VersionModule.MyVersion)
+        Dim row As DataRow = DeviceDataSet.Tables("Version").Rows(0)
+        version.Major = CInt(row("Major"))
+        version.Minor = CInt(row("Minor"))
+        version.Build = CInt(row("Build"))
+        version.Revision = CInt(row("Revision"))
+    End Sub
+
 End Class
 End Namespace

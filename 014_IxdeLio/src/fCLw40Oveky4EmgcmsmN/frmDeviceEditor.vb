@@ -29,16 +29,13 @@ Partial Friend Class frmDeviceEditor
     ''' <param name="e"></param>
     ''' <param name="m"></param>
     ''' <remarks></remarks>
-    Private Sub Form1_Load(ByVal e As Object, ByVal m As System.EventArgs)
+    Private Sub Form1_Load(ByVal e As Object, ByVal m As System.EventArgs) Handles MyBase.Load
 
         Dim ApplicativoBitrate As Integer
         Dim KernelBitrate As Integer
         Dim PcToEcuMsgID As Integer
         Dim EcuToPcMsgID As Integer
         Dim ElfDate As Date
-
-        ' Set first, before any loading routine below runs.
-        Me = Me
 
         ' Double buffering with painting only in WM_PAINT reduces flicker while many controls are
         ' filled.
@@ -261,7 +258,7 @@ Partial Friend Class frmDeviceEditor
                                 Dim lingua As String
                                 ' Language index 0 reads the it_IT column; every other index reads
                                 ' en_US.
-                                If LanguageIndex = 0 Then
+                                If SharedVars.extern_Selected_Language = 0 Then
                                     lingua = "it_IT"
                                 Else
                                     lingua = "en_US"
@@ -284,8 +281,8 @@ Partial Friend Class frmDeviceEditor
         End If
         ToolTip1.SetToolTip(EcuInfoBox, GetLangItem("ToolTip", "ECUINFO", Nothing))
 
-        AddHandler ProtocolTypeBox.MouseEnter, AddressOf ProtocolTypeBox_MouseEnter
-        AddHandler ProtocolTypeBox.MouseLeave, AddressOf ProtocolTypeBox_MouseLeave
+        AddHandler ProtocolTypeBox.MouseEnter, AddressOf ShowTooltipFormat
+        AddHandler ProtocolTypeBox.MouseLeave, AddressOf HideTooltipFormat
         WriteLog("caricamento - settati parametri grafici", False)
 
         'inserimento tasti traduzioni'
@@ -467,10 +464,10 @@ Partial Friend Class frmDeviceEditor
         ' above.
         If Me.LineApp.SelectedIndex = 0 Then
             Dim BitrateList As New List(Of String)
-            If CommDriver IsNot Nothing Then
+            If SharedVars.MyRemotable32AgentInterfaceObj IsNot Nothing Then
                 ' The driver's own list is used when a driver is loaded; otherwise the fixed list
                 ' of four values is used.
-                BitrateList = CommDriverInterface.GetCANBitRateList
+                BitrateList = SharedVars.MyRemotable32AgentInterfaceObj.GetCANBitRateList
             Else
                 BitrateList.Add("125")
                 BitrateList.Add("250")
@@ -508,8 +505,8 @@ Partial Friend Class frmDeviceEditor
         If LineKer.SelectedIndex = 0 Then
             Me.BitRateKer.Items.Clear()
             Dim BitrateList As New List(Of String)
-            If CommDriver IsNot Nothing Then
-                BitrateList = CommDriverInterface.GetCANBitRateList
+            If SharedVars.MyRemotable32AgentInterfaceObj IsNot Nothing Then
+                BitrateList = SharedVars.MyRemotable32AgentInterfaceObj.GetCANBitRateList
             Else
                 BitrateList.Add("125")
                 BitrateList.Add("250")
@@ -577,11 +574,11 @@ Partial Friend Class frmDeviceEditor
 
         ' Any previous ElfClass is disposed before a new one replaces it.
         If UseElf = True Then
-            If Elf IsNot Nothing Then
-                Elf.Dispose()
-                Elf = Nothing
+            If ElfClassObject IsNot Nothing Then
+                ElfClassObject.Dispose()
+                ElfClassObject = Nothing
             End If
-            Elf = New ElfClass()
+            ElfClassObject = New ElfClass()
         End If
         WriteLog("caricamento - fine caricamento elf", False)
         Main_Carica_dati_init1_controlli()
@@ -603,7 +600,7 @@ Partial Friend Class frmDeviceEditor
             ' ControlloDatiTabPageELF becomes True only when UseElf is set and the ELF file named
             ' in row 0 of ELFData exists on disk. It alone decides whether validation can be
             ' offered below.
-            If File.Exists(Elf_Name(StringModule.StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName"))) = True Then
+            If File.Exists(GetElfFullPath(StringModule.StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName"))) = True Then
                 ControlloDatiTabPageELF = True
             End If
         End If
@@ -683,7 +680,7 @@ Partial Friend Class frmDeviceEditor
             ' missing.
             If AutomaticValidation = True Then
                 If ValidationMessageEnabled = True Then
-                    Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 64, New String() {Elf_Name(StringModule.StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName"))})
+                    Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 64, New String() {GetElfFullPath(StringModule.StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName"))})
                 End If
             End If
 
@@ -804,6 +801,7 @@ Partial Friend Class frmDeviceEditor
         ' box during load does not run its CheckedChanged handler. The same ordering applies to
         ' TranslationDisabled.
         AddHandler AutomaticValidationIsEnabled.CheckedChanged, AddressOf AutomaticValidationIsEnabled_CheckedChanged
+        StartupModule.ApplicationReady = True
         WriteLog("caricamento - fine form load", False)
     End Sub
 
