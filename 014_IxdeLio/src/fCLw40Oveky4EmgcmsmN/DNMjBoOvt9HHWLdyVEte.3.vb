@@ -37,8 +37,8 @@ Partial Friend Class frmDeviceEditor
         ' An empty name means no file was picked.
         If ELFName = "" Then Exit Sub
 
-        AutomaticValidation = True
-        AutomaticValidationIsEnabled.Checked = AutomaticValidation
+        EnableAutomaticValidation = True
+        AutomaticValidationIsEnabled.Checked = EnableAutomaticValidation
 
         Dim DescAttuale As String = ""
         Dim ELFNameAttuale As String = ""
@@ -68,14 +68,11 @@ Partial Friend Class frmDeviceEditor
             ' DataTable.Select filter. The filter matches another row (ID differs from
             ' extern_shared_IndiceDevice) of the same device with ChildrenCount -1 that already uses this
             ' ELF name.
-            Dim SELECTION_STRING_ELF As String = "(DeviceName = '" & Replace(DeviceNameSorgente, "'", "''") & "') AND (ELFName = '" & Replace(ELFNameAttuale, "'", "''") & "')" & " AND (ChildrenCount = -1)" & " AND (ID <> " & Trim(Str(extern_shared_IndiceDevice)) & ")"
+            Dim SELECTION_STRING_ELF As String = "(DeviceName = '" & Replace(UCase(DeviceDataSet.DataSetName), "'", "''") & "') AND (ELFName = '" & Replace(ELFNameAttuale, "'", "''") & "')" & " AND (ChildrenCount = -1)" & " AND (ID <> " & Trim(Str(extern_shared_IndiceDevice)) & ")"
             If SharedVars.ECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Select(SELECTION_STRING_ELF).Length > 0 Then
                 Dim args(0) As String
                 args(0) = ""
-                Call ShowMessage(WarningTitle, _
-                    ElfAlreadyInUseMessage, _
-                    DefaultMessageIcon, _
-                    MsgBoxStyle.OkOnly, 28, args)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 28, args)
                 Exit Sub
             End If
         End If
@@ -105,7 +102,7 @@ Partial Friend Class frmDeviceEditor
         'Caricamento classe elf 
         Dim ErrorString As String = ""
         Dim ErrorNumber As Long
-        Dim resultBool As Boolean = ElfClassObject.LoadElfForValidation(AutomaticValidation, [ELFName], GetSupportedFunctionsFromSampleDll(), SelectElfFile_UseCurrentName(), GetValidationStructures(False), GetElfInfo(DeviceDataSet), "", 0, ErrorString, ErrorNumber)
+        Dim resultBool As Boolean = ElfClassObject.LoadElfForValidation(EnableAutomaticValidation, [ELFName], GetSupportedFunctionsFromSampleDll(), SelectElfFile_UseCurrentName(), GetValidationStructures(False), GetElfInfo(DeviceDataSet), "", 0, ErrorString, ErrorNumber)
         Dim UnitIndexAggiornato As Boolean
 
         If resultBool Then
@@ -166,12 +163,12 @@ Partial Friend Class frmDeviceEditor
                     SharedVars.ECTDevicesXMLClassObj.LoadDeviceList(Me, SharedVars.MyRemotableDatabaseManagementInterfaceObj, ConnectionString, IxdeLio.EditorElaborazioneTabCanModule.GetELFCodesAndPaths(), False, False, DbAbsName)
                     'ripristino extern_shared_IndiceDevice(geloso!!!)
                     For k As Integer = 0 To SharedVars.ECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows.Count - 1
-                        If UCase(CStr(SharedVars.ECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows(k)("DeviceName"))) = DeviceNameSorgente Then
+                        If UCase(CStr(SharedVars.ECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows(k)("DeviceName"))) = UCase(DeviceDataSet.DataSetName) Then
                             If UCase(CStr(SharedVars.ECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows(k)("ELFName"))) = ELFNameAttuale Then
                                 If CInt(SharedVars.ECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows(k)("ChildrenCount")) < 0 Then
-                                    'aggiorna extern_shared_IndiceDevice e PathNameDeviceEditor
+                                    'aggiorna extern_shared_IndiceDevice e DeviceFileName
                                     extern_shared_IndiceDevice = k
-                                    PathNameDeviceEditor = SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(k)
+                                    DeviceFileName = SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(k)
                                     Exit For
                                 End If
                             End If
@@ -277,11 +274,11 @@ Partial Friend Class frmDeviceEditor
         UserClick = True
 
         ' Dynamic fields are written only for sub-forms that currently exist.
-        If Curvesform() IsNot Nothing Then Call Db_OperDynamicFields("Curves", Curvesform().ARRAY_ALL)
-        If MapsForm() IsNot Nothing Then Call Db_OperDynamicFields("Maps", MapsForm().ARRAY_ALL)
-        If Cuboidsform() IsNot Nothing Then Call Db_OperDynamicFields("Cuboids", Cuboidsform().ARRAY_ALL)
-        If Channelsform() IsNot Nothing Then Call Db_OperDynamicFields("Channels", Channelsform().CHANNELS_ALL)
-        If Valuesform() IsNot Nothing Then Call Db_OperDynamicFields("Values", Valuesform().VALUES_ALL)
+        If GetCalibrationCurvesControl() IsNot Nothing Then Call Db_OperDynamicFields("Curves", GetCalibrationCurvesControl().ARRAY_ALL)
+        If GetCalibrationMapsControl() IsNot Nothing Then Call Db_OperDynamicFields("Maps", GetCalibrationMapsControl().ARRAY_ALL)
+        If GetCalibrationCuboidsControl() IsNot Nothing Then Call Db_OperDynamicFields("Cuboids", GetCalibrationCuboidsControl().ARRAY_ALL)
+        If GetChannelsControl() IsNot Nothing Then Call Db_OperDynamicFields("Channels", GetChannelsControl().CHANNELS_ALL)
+        If GetCalibrationValuesControl() IsNot Nothing Then Call Db_OperDynamicFields("Values", GetCalibrationValuesControl().VALUES_ALL)
 
         Call SendDebugMessage(3, "SAVESC1" & Str(My.Computer.Clock.TickCount / 1000))
 
@@ -323,7 +320,7 @@ Partial Friend Class frmDeviceEditor
         ' The flag is cleared after updating, so repeated events do not apply the same change
         ' again.
         If IxdeLio.EditorElaborazioneTabCanModule.ChannelItemChanged And Not FromHandlerNotOking Then
-            Channelsform().UpdateChannel(Me)
+            GetChannelsControl().UpdateChannel(Me)
             IxdeLio.EditorElaborazioneTabCanModule.ChannelItemChanged = False
         End If
     End Sub
@@ -340,17 +337,17 @@ Partial Friend Class frmDeviceEditor
         Select Case DirectCast(e, System.Windows.Forms.TabControl).SelectedTab.Name
             Case "TabPageELF"
             Case "TabPageChannels"
-                Call AggiornaVistaTab(Channelsform().CHANNELS_ALL, Me)
+                Call AggiornaVistaTab(GetChannelsControl().CHANNELS_ALL, Me)
                 'grafica gruppi
-                Channelsform().ChannelsBar.PropertyControlRefresh()
+                GetChannelsControl().ChannelsBar.PropertyControlRefresh()
             Case "TabPageVirtualChannels"
-                Call AggiornaVistaTab(VirtualChannelsform().VIRTUALCHANNELS_ALL, Me)
+                Call AggiornaVistaTab(GetVirtualChannelsControl().VIRTUALCHANNELS_ALL, Me)
                 'grafica gruppi
-                VirtualChannelsform().VirtualChannelsBar.PropertyControlRefresh()
+                GetVirtualChannelsControl().VirtualChannelsBar.PropertyControlRefresh()
             Case "TabPageCalibrations"
-                Call AggiornaVistaTab(Valuesform().VALUES_ALL, Me)
+                Call AggiornaVistaTab(GetCalibrationValuesControl().VALUES_ALL, Me)
                 'grafica gruppi
-                Valuesform().ValuesBar.PropertyControlRefresh()
+                GetCalibrationValuesControl().ValuesBar.PropertyControlRefresh()
             Case "TabPageGroups"
 
             Case Else

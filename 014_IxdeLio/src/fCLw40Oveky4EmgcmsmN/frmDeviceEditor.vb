@@ -678,7 +678,7 @@ Partial Friend Class frmDeviceEditor
         If UseElf = True Then
             ' Message 64 names the ELF file whenever both flags are on, even if that file is
             ' missing.
-            If AutomaticValidation = True Then
+            If EnableAutomaticValidation = True Then
                 If ValidationMessageEnabled = True Then
                     Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 64, New String() {GetElfFullPath(StringModule.StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName"))})
                 End If
