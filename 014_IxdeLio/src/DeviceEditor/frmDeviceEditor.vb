@@ -63,7 +63,7 @@ Partial Friend Class frmDeviceEditor
         ' CAN_Id value nor any id already in CAN_Id_List. Cancel leaves without adding a row.
         Do
             ReDim NewToAPP_TxT(-1)
-            mess = CaricaDatoAppCAN(frmDeviceEditor_language_table, frmDeviceEditor_messages_table, frmDeviceEditor_language_col, 31, NewToAPP_TxT, "0x" & Hex(ToApp), "", b_Cancel, False)
+            mess = Gestione_InputBox(Me, Text, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 31, NewToAPP_TxT, "0x" & Hex(ToApp), "", b_Cancel, False)
             If b_Cancel = True Then
                 Exit Sub
             End If
@@ -96,7 +96,7 @@ Partial Friend Class frmDeviceEditor
         ' duplicates.
         Do
             ReDim NewXAPP_TxT(-1)
-            mess = CaricaDatoAppCAN(frmDeviceEditor_language_table, frmDeviceEditor_messages_table, frmDeviceEditor_language_col, 32, NewXAPP_TxT, "0x" & Hex(XApp), "", b_Cancel, False)
+            mess = Gestione_InputBox(Me, Text, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 32, NewXAPP_TxT, "0x" & Hex(XApp), "", b_Cancel, False)
             If b_Cancel = True Then
                 Exit Sub
             End If
@@ -111,7 +111,7 @@ Partial Friend Class frmDeviceEditor
         Dim NewToKernel As Integer
         Do
             ReDim NewToKernel_TxT(-1)
-            mess = CaricaDatoAppCAN(frmDeviceEditor_language_table, frmDeviceEditor_messages_table, frmDeviceEditor_language_col, 33, NewToKernel_TxT, "0x" & Hex(ToKernel), "", b_Cancel, False)
+            mess = Gestione_InputBox(Me, Text, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 33, NewToKernel_TxT, "0x" & Hex(ToKernel), "", b_Cancel, False)
             If b_Cancel = True Then
                 Exit Sub
             End If
@@ -126,7 +126,7 @@ Partial Friend Class frmDeviceEditor
         Dim NewXKernel As Integer
         Do
             ReDim NewXKernel_TxT(-1)
-            mess = CaricaDatoAppCAN(frmDeviceEditor_language_table, frmDeviceEditor_messages_table, frmDeviceEditor_language_col, 34, NewXKernel_TxT, "0x" & Hex(XKernel), "", b_Cancel, False)
+            mess = Gestione_InputBox(Me, Text, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 34, NewXKernel_TxT, "0x" & Hex(XKernel), "", b_Cancel, False)
             If b_Cancel = True Then
                 Exit Sub
             End If

@@ -15,12 +15,12 @@ Namespace fCLw40Oveky4EmgcmsmN
         ''' <summary>Card field contents management</summary>
         Public Sub ControlloEstremi_Kernel(Optional ByVal e As Boolean = True)
             Dim m As Integer
-            Select Case Card.GetLine_Kernel(DeviceDataSet)
+            Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_Kernel(DeviceDataSet)
                 Case "CAN", "ETHERNET"
                     ' Blue text means the edited value differs from the stored card field. Both
                     ' sides are parsed first, so a difference only in hex, decimal or separator
                     ' formatting stays black.
-                    If ValTollerante_EsaDecSeparatori(GetCardField(ds5, CardField.CanIDBaseToPC_Kernel), False) = ValTollerante_EsaDecSeparatori(CanIDBaseToPC_Kernel.Text, False) Then
+                    If ValTollerante_EsaDecSeparatori(CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT4), False) = ValTollerante_EsaDecSeparatori(CanIDBaseToPC_Kernel.Text, False) Then
                         CanIDBaseToPC_Kernel.ForeColor = Color.Black
                     Else
                         CanIDBaseToPC_Kernel.ForeColor = Color.Blue
@@ -31,7 +31,7 @@ Namespace fCLw40Oveky4EmgcmsmN
                             Dim z As Integer = ValTollerante_EsaDecSeparatori(CanIDBaseToPC_Kernel.Text, False)
 
                             Dim j As Boolean = True
-                            If CardStruct(ActualCardIndex).Kernel_Extended_CAN_Id_Flag Then
+                            If DeviceSettingsList(DeviceKey).Kernel_Extended_CAN_Id_Flag Then
                                 Call EstrapolaDatiDaIdEstesoSingolo(z, m, hHYOtPalgag)
                                 ' In extended mode, the third value returned must be at most
                                 ' 262143 (2^18 - 1). Otherwise the field is marked invalid.
@@ -41,9 +41,9 @@ Namespace fCLw40Oveky4EmgcmsmN
                             End If
 
                             Dim nNumberOfBitsEcuAddress As Integer = 11
-                            If CardStruct(ActualCardIndex).Kernel_Extended_CAN_Id_Flag Then nNumberOfBitsEcuAddress = 29
+                            If DeviceSettingsList(DeviceKey).Kernel_Extended_CAN_Id_Flag Then nNumberOfBitsEcuAddress = 29
                             If j Then
-                                Select Case Card.GetLine_Kernel(ds5)
+                                Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_Kernel(ds5)
                                     Case "CAN"
                                         ' With 29-bit IDs any extracted value is accepted here.
                                         ' Only the 11-bit case limits it to 0..65535.
@@ -77,7 +77,7 @@ Namespace fCLw40Oveky4EmgcmsmN
                         CanIDBaseToPC_Kernel.BackColor = Color.Red
                     End If
                 Case "K-LINE"
-                    If ValTollerante_EsaDecSeparatori(GetCardField(ds5, CardField.CanIDBaseToPC_Kernel), False) = ValTollerante_EsaDecSeparatori(CanIDBaseToPC_Kernel.Text, False) Then
+                    If ValTollerante_EsaDecSeparatori(CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT4), False) = ValTollerante_EsaDecSeparatori(CanIDBaseToPC_Kernel.Text, False) Then
                         CanIDBaseToPC_Kernel.ForeColor = Color.Black
                     Else
                         CanIDBaseToPC_Kernel.ForeColor = Color.Blue

@@ -45,7 +45,7 @@ Partial Friend Class frmDeviceEditor
         ' Must come after the save above, because it overwrites whatever was typed.
         CanIDBaseToEcu_App.Text = CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT1)
 
-        CheckClickApplication_App_2_ECU_CANbox(True)
+        ValidateCanIDApp(True)
         TextChanged_App(True)
 
         ' metto anche il resto nella sua forma // QUINDI ABBIAMO QUI GIA' COERENZA NELLO SCHERMO E NEL REPOSITORY
@@ -99,7 +99,7 @@ Partial Friend Class frmDeviceEditor
 
                     ' verifico validita' rispetto al protocollo scelto
                     If valueOk Then
-                        Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_Kernel(PC_Host)
+                        Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_Kernel(DeviceDataSet)
                             Case "CAN"
                                 valueOk = ((baseBits = 29) Or (idFinalPart >= 0 And idFinalPart <= 65535))
                             Case "ETHERNET"
@@ -176,12 +176,12 @@ Partial Friend Class frmDeviceEditor
         ' Trim.
         CanIDBaseToEcu_Kernel.Text = CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT2).Trim()
 
-        TextChanged_Kernel(True)
-        CheckClickApplication_Kernel_2_ECU_CANbox(True)
+        ControlloEstremi_Kernel(True)
+        k4BOwRbchvv(True)
         Formattazione()
 
-        TextChanged_Kernel(True)
-        CheckClickApplication_Kernel_2_ECU_CANbox(True)
+        ControlloEstremi_Kernel(True)
+        k4BOwRbchvv(True)
 
         ' metto anche il resto nella sua forma // QUINDI ABBIAMO QUI GIA' COERENZA NELLO SCHERMO E NEL REPOSITORY
         Formattazione()
@@ -195,7 +195,7 @@ Partial Friend Class frmDeviceEditor
     Public Sub Formattazione()
 
         ' metto anche il resto nella sua forma // QUINDI ABBIAMO QUI GIA' COERENZA NELLO SCHERMO E NEL REPOSITORY
-        Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_App(PC_Host)
+        Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_App(DeviceDataSet)
             Case "CAN", "ETHERNET"
                 If DeviceSettingsList(DeviceKey).App_Extended_CAN_Id_Flag Then
                     If (App_CAN_Id_Base_New <> App_CAN_Id_Base_Old) Then
@@ -207,7 +207,7 @@ Partial Friend Class frmDeviceEditor
             Case Else
         End Select
 
-        Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_Kernel(PC_Host)
+        Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_Kernel(DeviceDataSet)
             Case "CAN", "ETHERNET"
 
             Case "K-LINE"
@@ -256,7 +256,7 @@ Partial Friend Class frmDeviceEditor
 
                     ' verifico validita' rispetto al protocollo scelto
                     If valueOk Then
-                        Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_Kernel(PC_Host)
+                        Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_Kernel(DeviceDataSet)
                             Case "CAN"
                                 valueOk = ((baseBits = 29) Or (idFinalPart >= 0 And idFinalPart <= 65535))
                             Case "ETHERNET"
@@ -324,12 +324,12 @@ Partial Friend Class frmDeviceEditor
         CanIDBaseToPC_Kernel.ForeColor = Black
         CanIDBaseToPC_Kernel.Text = CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT4).Trim()
 
-        TextChanged_Kernel(True)
-        CheckClickApplication_Kernel_2_ECU_CANbox(True)
+        ControlloEstremi_Kernel(True)
+        k4BOwRbchvv(True)
         Formattazione()
 
-        TextChanged_Kernel(True)
-        CheckClickApplication_Kernel_2_ECU_CANbox(True)
+        ControlloEstremi_Kernel(True)
+        k4BOwRbchvv(True)
 
         ' metto anche il resto nella sua forma // QUINDI ABBIAMO QUI GIA' COERENZA NELLO SCHERMO E NEL REPOSITORY
         Formattazione()
@@ -342,7 +342,7 @@ Partial Friend Class frmDeviceEditor
             Exit Sub
         End If
         TextChanged_App(True)
-        CheckClickApplication_App_2_ECU_CANbox(True)
+        ValidateCanIDApp(True)
         Formattazione()
     End Sub
 
@@ -355,7 +355,7 @@ Partial Friend Class frmDeviceEditor
         '/////////////////////////////////////////
         ' black and red logic
         '/////////////////////////////////////////
-        Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_App(PC_Host)
+        Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_App(DeviceDataSet)
             Case "CAN", "ETHERNET"
                 Dim App_Can_Id_dec As Integer
 
@@ -481,7 +481,7 @@ Partial Friend Class frmDeviceEditor
         End If
         Dim Keycode As Short = eventArgs.KeyCode
         If Keycode = System.Windows.Forms.Keys.Return Then
-            CanIDBaseToPC_App_Leave()
+            CanIdAppUpdate()
         End If
     End Sub
 
@@ -490,7 +490,7 @@ Partial Friend Class frmDeviceEditor
         If Not form_already_loaded Then
             Exit Sub
         End If
-        CanIDBaseToPC_App_Leave()
+        CanIdAppUpdate()
     End Sub
 
 End Class
