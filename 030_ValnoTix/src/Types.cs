@@ -30,7 +30,7 @@ namespace ValnoTix
       /// The dictionary is stored by reference, not copied, so later changes made by the caller
       /// show up in this group.
       /// </summary>
-      public propertyGroup(string description, Dictionary<int, propertyItem> itemDictionary, bool logicallyvisible, bool enabled = true)
+      public propertyGroup(string description, Dictionary<int, propertyItem> itemDictionary, bool logicallyvisible = true, bool enabled = true)
       {
         this.itemDictionary = itemDictionary;
         groupDescription = description;
@@ -103,7 +103,7 @@ namespace ValnoTix
       /// defaults to -1. Any comparison with NaN is false, so checks against an absent limit never
       /// match.
       /// </summary>
-      public propertyItem(string name, string description, PROPERTYCONTROL_ITEMTYPE pcit, Control customControl, object value = null, object values = null,
+      public propertyItem(string name, string description, PROPERTYCONTROL_ITEMTYPE pcit = PROPERTYCONTROL_ITEMTYPE.TEXT, Control customControl = null, object value = null, object values = null,
         bool enabled = true, bool visible = true, Color foregroundColor = default(Color), Color backgroundColor = default(Color), int customHeight = -1, double minimum = Double.NaN,
         double maximum = Double.NaN, string tooltip = "", bool isInError = false)
       {

@@ -135,19 +135,19 @@ Partial Public Class ChannelsControl
 
                                     ' Each combo's text is turned into its position in the
                                     ' matching list, and that index is passed to the handler.
-                                    SelDataType_SelectedIndexChanged_Code(GetIndexOfItemInList(Convert.ToString(value), TipiDati_ACCESS_DATA))
+                                    SelDataType_SelectedIndexChanged_Code(GetIndexOfItemInList(Convert.ToString(value), ListaTipiDatoBase0))
 
                                 Case "SelConvType"
 
-                                    SelConvType_SelectedIndexChanged_Code(IndiceTipoConversione(Convert.ToString(value)))
+                                    SelConvType_SelectedIndexChanged_Code(GetIndexOfItemInList(Convert.ToString(value), ListaConversioniBase0))
 
                                 Case "LoggerNBytes"
 
-                                    SelPer_SelectedIndexChanged_Code(GetIndexOfItemInList(Convert.ToString(value), Per_ACCESS_DATA))
+                                    SelPer_SelectedIndexChanged_Code(GetIndexOfItemInList(Convert.ToString(value), NByte_Channel_Preload))
 
                                 Case "ListaCorrezioni"
 
-                                    ListaCorrezioni_SelectedIndexChanged_Code(GetIndexOfItemInList(Convert.ToString(value), Correzioni_ACCESS_DATA))
+                                    ListaCorrezioni_SelectedIndexChanged_Code(GetIndexOfItemInList(Convert.ToString(value), ListaCorrezioniBase0))
 
                             End Select
 
@@ -269,7 +269,7 @@ Partial Public Class ChannelsControl
 
                     ' Runs for every named, enabled item, even when index-change handling is
                     ' disabled, so the panel is refilled from the current row.
-                    SelectedRowsGridDatiChange(GetChannelsControl().IndiceRecordCanaleCorrenteBase0, False)
+                    VisualizzaCanale(GetChannelsControl().IndiceRecordCanaleCorrenteBase0, False)
 
                 End If
 
@@ -318,14 +318,14 @@ Partial Public Class ChannelsControl
         ' Validation is switched on first, and the main form's check box is updated to match.
         If Not AUTOMATICVALIDATIONENABLED Then
             AUTOMATICVALIDATIONENABLED = True
-            f1.AutomaticValidationIsEnabled.Checked = AUTOMATICVALIDATIONENABLED
+            frmDeviceEditor.AutomaticValidationIsEnabled.Checked = AUTOMATICVALIDATIONENABLED
         End If
 
         Dim OLDindiceCorrenteBase0 As Int32
         Dim wDataRiferimento As DateTime
         Dim wStringaTempo As String
 
-        OLDindiceCorrenteBase0 = IndiceCorrenteBase0()
+        OLDindiceCorrenteBase0 = IndiceRecordCanaleCorrenteBase0
 
 
         ClearNeedListChild(GetChannelsControl().CHANNELS_ALL)
@@ -344,10 +344,10 @@ Partial Public Class ChannelsControl
         ' empty table sets the current index to -1.
         If OLDindiceCorrenteBase0 < DeviceDataSet.Tables("Channels").Rows.Count Then
             If OLDindiceCorrenteBase0 = -1 And DeviceDataSet.Tables("Channels").Rows.Count > 0 Then OLDindiceCorrenteBase0 = 0
-            SelectedRowsGridDatiChange(OLDindiceCorrenteBase0, False)
+            VisualizzaCanale(OLDindiceCorrenteBase0, False)
         Else
             If DeviceDataSet.Tables("Channels").Rows.Count > 0 Then
-                SelectedRowsGridDatiChange(DeviceDataSet.Tables("Channels").Rows.Count - 1, False)
+                VisualizzaCanale(DeviceDataSet.Tables("Channels").Rows.Count - 1, False)
             Else
                 IndiceRecordCanaleCorrenteBase0 = -1
             End If
@@ -471,7 +471,7 @@ Partial Public Class ChannelsControl
         If (CHANNELS_ALL.Rows(IndiceRecordCanaleCorrenteBase0).Visible = False) Then
 
             If index > -1 Then
-                SelectedRowsGridDatiChange(index, False)
+                VisualizzaCanale(index, False)
             Else
                 'in questo caso lo nascondo il componente ChannelBar
                 CType(ChannelsBar, System.Windows.Forms.Control).Visible = False
@@ -480,7 +480,7 @@ Partial Public Class ChannelsControl
 
             End If
         Else
-            SelectedRowsGridDatiChange(IndiceRecordCanaleCorrenteBase0, False)
+            VisualizzaCanale(IndiceRecordCanaleCorrenteBase0, False)
         End If
 
     End Sub
@@ -498,8 +498,8 @@ Partial Public Class ChannelsControl
 
                 ' Str puts a leading space before positive numbers, so Trim is needed: with
                 ' TastiLingua = 2 the column is "VarNameL2".
-                Varname = "VarNameL" & Trim(Str(TastiLingua))
-                Desc = "DescL" & Trim(Str(TastiLingua))
+                Varname = "VarNameL" & Trim(Str(SharedVars.extern_Selected_Language))
+                Desc = "DescL" & Trim(Str(SharedVars.extern_Selected_Language))
                 FactoryName = SostituisciAsterispoFattoriale(UCase(Trim(RICERCATO_Channel.Text)))
                 ' The field itself is the loop variable here, so it is put back to indexReset
                 ' below, and the selection moves only through SelectedRowsGridDatiChange.
@@ -539,7 +539,7 @@ Partial Public Class ChannelsControl
 
                 IndiceRecordCanaleCorrenteBase0 = indexReset
                 If IndiceRec >= 0 Then
-                    SelectedRowsGridDatiChange(IndiceRec, False)
+                    VisualizzaCanale(IndiceRec, False)
                 End If
 
         End Select

@@ -17,13 +17,13 @@ Partial Public Class ChannelsControl
     ''' Leaving the field uses the on-leave variant, not the plain text handler.
     ''' </summary>
     Private Sub CanDatiLoggerNBytes_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        ProgramProperties.ManageTextPropertyOnLeave(CType(sender, System.Windows.Forms.TextBox), IndiceRecordCanaleCorrenteBase0, "Channels")
+        CommonModule1.TextBoxLostFocusHandler(CType(sender, System.Windows.Forms.TextBox), IndiceRecordCanaleCorrenteBase0, "Channels")
     End Sub
 
     Sub PersoScala(ByVal ctrl As TextBox)
         ' While Modifica_Bloccata is set, the text is neither written nor tracked.
         If Not Modifica_Bloccata Then
-            ProgramProperties.ManageTextProperty(ctrl, IndiceRecordCanaleCorrenteBase0, "Channels")
+            CommonModule1.TextBoxLostFocusHandler(ctrl, IndiceRecordCanaleCorrenteBase0, "Channels")
             If (IndiceRecordCanaleCorrenteBase0 >= 0) Then
                 Dim SetModified As Boolean
                 PasswordManagement.AddPropertyChanged(TrackPropertyChanges, _
@@ -43,7 +43,7 @@ Partial Public Class ChannelsControl
         If Not Modifica_Bloccata Then
             ' Only Enter commits the edit; other keys fall through without touching the row.
             If e.KeyCode = Keys.Enter Then
-                ProgramProperties.ManageTextProperty(ctrl, e, IndiceRecordCanaleCorrenteBase0, "Channels")
+                CommonModule1.TextBoxKeyDownHandler(ctrl, e, IndiceRecordCanaleCorrenteBase0, "Channels")
                 If (IndiceRecordCanaleCorrenteBase0 >= 0) Then
                     Dim SetModified As Boolean
                     PasswordManagement.AddPropertyChanged(TrackPropertyChanges, _
@@ -60,19 +60,19 @@ Partial Public Class ChannelsControl
     End Sub
     Private Sub CanDatiDefault_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles CanDatiDefault.KeyDown
         If Not Modifica_Bloccata Then
-            ProgramProperties.ManageTextProperty(CType(sender, System.Windows.Forms.TextBox), e, IndiceRecordCanaleCorrenteBase0, "Channels")
+            CommonModule1.TextBoxKeyDownHandler(CType(sender, System.Windows.Forms.TextBox), e, IndiceRecordCanaleCorrenteBase0, "Channels")
         End If
     End Sub
 
     Private Sub CanDatiDefault_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CanDatiDefault.LostFocus
         If Not Modifica_Bloccata Then
-            ProgramProperties.ManageTextProperty(CType(sender, System.Windows.Forms.TextBox), IndiceRecordCanaleCorrenteBase0, "Channels")
+            CommonModule1.TextBoxLostFocusHandler(CType(sender, System.Windows.Forms.TextBox), IndiceRecordCanaleCorrenteBase0, "Channels")
         End If
     End Sub
 
     Private Sub CanDatiDefault_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CanDatiDefault.TextChanged
         If Not Modifica_Bloccata Then
-            ProgramProperties.ManageTextProperty(CType(sender, System.Windows.Forms.TextBox), IndiceRecordCanaleCorrenteBase0, "Channels")
+            CommonModule1.TextBoxTextChangedHandler(CType(sender, System.Windows.Forms.TextBox), IndiceRecordCanaleCorrenteBase0, "Channels")
         End If
     End Sub
 #End Region
@@ -85,19 +85,19 @@ Partial Public Class ChannelsControl
 
     Private Sub TextProperty_LostFocus(ByVal sender As Object, ByVal e As EventArgs)
         If Not Modifica_Bloccata Then
-            ProgramProperties.ManageTextPropertyOnLeave(CType(sender, System.Windows.Forms.TextBox), IndiceRecordCanaleCorrenteBase0, "Channels")
+            CommonModule1.TextBoxLostFocusHandler(CType(sender, System.Windows.Forms.TextBox), IndiceRecordCanaleCorrenteBase0, "Channels")
         End If
     End Sub
 
     Private Sub TextProperty_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
         If Not Modifica_Bloccata Then
-            ProgramProperties.ManageTextProperty(CType(sender, TextBox), e, IndiceRecordCanaleCorrenteBase0, "Channels")
+            CommonModule1.TextBoxKeyDownHandler(CType(sender, TextBox), e, IndiceRecordCanaleCorrenteBase0, "Channels")
         End If
     End Sub
 
     Private Sub CanDatiLoggerNBytes_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CanDatiLoggerNBytes.TextChanged
         ' Writes the text into the row on every change, not only on Enter or leave.
-        If (IndiceRecordCanaleCorrenteBase0 >= 0) Then ProgramProperties.RightManageRowText(DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0), CanDatiLoggerNBytes, False, "", False, False)
+        If (IndiceRecordCanaleCorrenteBase0 >= 0) Then frmS.ValidaCampoScalatura(DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0), CanDatiLoggerNBytes, False, "", False, False)
     End Sub
 
 #End Region
@@ -113,7 +113,7 @@ Partial Public Class ChannelsControl
                 ' the index. The dependent refreshes run only on a real change.
                 If OldVal <> CType(NewVal, String) Then
                     DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0)("CorrectionType") = CType(NewVal, String)
-                    ProgramProperties.SetAutomaticConfigurationModified(True)
+                    SetChangedflag(True)
                     ProgramProperties.CanaliRelatedByChannelsTable(CHANNELS_ALL)
                     ProgramProperties.RiempiListaSchema()
                     ProgramProperties.AdCorrectionType(CHANNELS_ALL)
@@ -143,7 +143,7 @@ Partial Public Class ChannelsControl
             If (IndiceRecordCanaleCorrenteBase0 >= 0) Then
                 backColorRet = System.Drawing.SystemColors.WindowText
                 codeText = CStr(NewValueShort)
-                FindRet = ProgramProperties.HowManageTextProperty(DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0),
+                FindRet = InserisciValoreNelRecord(DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0),
                                                       "Type",
                                                       codeText,
                                                       True,
@@ -171,7 +171,7 @@ Partial Public Class ChannelsControl
                 ' The configuration is flagged and the channel controls refilled only when the
                 ' tracking call reports a change.
                 If SetModified Then
-                    ProgramProperties.SetAutomaticConfigurationModified(True)
+                    SetChangedflag(True)
                     ProgramProperties.ExtractAndApplyUnitOfMeasureCode()
                     RiempiControlliCanale()
                     RiempiDefaultCanale()
@@ -200,7 +200,7 @@ Partial Public Class ChannelsControl
                 Dim backColorRet As Color = System.Drawing.SystemColors.WindowText
                 Dim OffLimitField As Boolean
                 Dim codeText As String = CStr(NewValueShort)
-                ProgramProperties.HowManageTextProperty(DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0),
+                InserisciValoreNelRecord(DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0),
                                                "Type",
                                                codeText,
                                                True,
@@ -221,7 +221,7 @@ Partial Public Class ChannelsControl
                 Dim NewPer As Short = PasswordManagement.CodifyLoggerMaxPer(CShort(newValueIndex))
                 If CStr(DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0)("LoggerMaxPer")) <> CType(NewPer, String) Then
                     DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0)("LoggerMaxPer") = CType(NewPer, String)
-                    ProgramProperties.SetAutomaticConfigurationModified(True)
+                    SetChangedflag(True)
                     ' AcceptChanges commits pending edits on every row of Channels, not just this
                     ' one, so their RowState returns to Unchanged. The modified flag is set first
                     ' for that reason.
@@ -232,7 +232,7 @@ Partial Public Class ChannelsControl
                 ' With no selection (negative index) the period is stored as "0".
                 If CStr(DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0)("LoggerMaxPer")) <> "0" Then
                     DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0)("LoggerMaxPer") = "0"
-                    ProgramProperties.SetAutomaticConfigurationModified(True)
+                    SetChangedflag(True)
                     DeviceDataSet.Tables("Channels").AcceptChanges()
                     ProgramProperties.RiempiListaSchema()
                 End If

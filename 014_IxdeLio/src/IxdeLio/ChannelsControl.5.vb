@@ -12,7 +12,7 @@ Partial Public Class ChannelsControl
   Public Sub UpdateChannel(ByVal ownerform As Form)
     ' A reload only runs when nothing is pending. The copy below is followed by AcceptChanges on
     ' the whole dataset, which would fold any unsaved edit into the baseline.
-    If HasChanges() Or DeviceDataSet.HasChanges Then Exit Sub
+    If HasPendingModifications() Or DeviceDataSet.HasChanges Then Exit Sub
     Dim HHSet As New DataSet
     Dim ritrasmissioneSenzadomandare As Boolean
     If IO.File.Exists(ECT_SharedData.GetDevice_PathAndCompleteName(VariabiliLocali.DeviceId)) Then
@@ -29,7 +29,7 @@ Partial Public Class ChannelsControl
               If CInt(DeviceDataSet.Tables("Channels").Rows(MYRecCount).Item("TabAdr")) = TabAdrCanaleCorrente Then
                 CopiaDataRow(rows(0), DeviceDataSet.Tables("Channels").Rows(MYRecCount)) ' aggiorna le eventuali modifiche
                 DeviceDataSet.AcceptChanges()
-                HasChangesCh(False)
+                SetChangedflag(False)
                 If TabAdrCanaleCorrente = IndiceRecordCanaleCorrenteBase0 Then VisualizzaCanale(TabAdrCanaleCorrente + 1, False)
                 Exit For
               End If
@@ -53,11 +53,11 @@ Partial Public Class ChannelsControl
   Private Sub CHANNELS_ALL_CellEndEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles CHANNELS_ALL.CellEndEdit
     If bindingEnabled Then
       RiportaValoriControlliSuDataRow(CHANNELS_ALL)
-      HasChangesCh(True)
+      SetChangedflag(True)
       ' A checkbox edit is committed at once, so the save buttons and the channel data are
       ' refreshed. Other cells only update which controls are enabled.
       If CType(sender, DataGridView).Rows(e.RowIndex).Cells(e.ColumnIndex).GetType.Name = "DataGridViewCheckBoxCell" Then
-        AggiornaPulsantiSalvataggio(HasChanges())
+        frmDeviceEditor.MakeSaveButtonsAvailable(False)
         AggiornaDatiCanale()
       Else
         EnableDisableControls()
@@ -71,7 +71,7 @@ Partial Public Class ChannelsControl
   End Sub
 
   Private Sub CHANNELS_ALL_RowEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles CHANNELS_ALL.RowEnter
-    If bindingEnabled Then SelezionaRigaCanale(e.RowIndex)
+    If bindingEnabled Then VisualizzaCanale(e.RowIndex)
   End Sub
 
 #Region " Menu "
@@ -144,7 +144,7 @@ Partial Public Class ChannelsControl
           ' AcceptChanges clears the row states, so after it the control's own HasChangesCh flag
           ' is the only thing that keeps the rescale pending for saving.
           DeviceDataSet.Tables("Channels").AcceptChanges()
-          HasChangesCh(True)
+          SetChangedflag(True)
           EnableDisableControls()
         End If
         Windows.Forms.Cursor.Current = Cursors.Default
@@ -154,7 +154,7 @@ Partial Public Class ChannelsControl
         CheckAllPropertiesModify(CHANNELS_ALL)
 
         Dim temp As Integer
-        temp = EstraiIndiceRecordCanaleCorrente() ' salva l'indice del canale corrente
+        temp = IndiceRecordCanaleCorrenteBase0 ' salva l'indice del canale corrente
         VisualizzaCanale(temp, False)
 
       End If
@@ -179,7 +179,7 @@ Partial Public Class ChannelsControl
       If Me.Visible Then
         AdattaGriglia(CHANNELS_ALL, Me)
         ' CurrentRow is Nothing when the grid has no rows.
-        If CHANNELS_ALL.CurrentRow IsNot Nothing Then SelezionaRigaCanale(CHANNELS_ALL.CurrentRow.Index)
+        If CHANNELS_ALL.CurrentRow IsNot Nothing Then VisualizzaCanale(CHANNELS_ALL.CurrentRow.Index)
       End If
     End If
   End Sub
@@ -249,7 +249,7 @@ Partial Public Class ChannelsControl
     Next
     DeviceDataSet.Tables("Channels").Clear()
         CopyTables(key, DeviceDataSet.Tables("Channels"), "")
-    HasChangesCh(True)
+    SetChangedflag(True)
     ' As in the rescale, the rebuilt table is accepted as a baseline, and HasChangesCh(True) is
     ' what marks the new order as still to be saved.
     DeviceDataSet.Tables("Channels").AcceptChanges()
@@ -324,7 +324,7 @@ Partial Public Class ChannelsControl
   End Sub
 
   Private Sub ChannelsNavigator_TSSizeChecker_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ChannelsNavigator_TSSizeChecker.Click
-    Dim IndexToReload As Integer = EstraiIndiceRecordCanaleCorrente()
+    Dim IndexToReload As Integer = IndiceRecordCanaleCorrenteBase0
     RiportaValoriControlliSuDataRow(GetChannelsControl().CHANNELS_ALL)
     ' The control stays hidden while the current channel is rebuilt, and is shown again only at
     ' the end.

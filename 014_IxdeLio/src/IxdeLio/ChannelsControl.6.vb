@@ -105,10 +105,10 @@ Partial Public Class ChannelsControl
         CorreggiRappresentazioneVerticalScrollBarDataGridView(CHANNELS_ALL)
         ' Moves to the last channel, which is the last added one; the scrollbar fix runs before
         ' and after the move.
-        If DeviceDataSet.Tables("Channels").Rows.Count > 0 Then MoveToRecordDB(DeviceDataSet.Tables("Channels").Rows.Count - 1, False)
+        If DeviceDataSet.Tables("Channels").Rows.Count > 0 Then VisualizzaCanale(DeviceDataSet.Tables("Channels").Rows.Count - 1, False)
         CorreggiRappresentazioneVerticalScrollBarDataGridView(CHANNELS_ALL)
 
-        PulsanteAbilitazionePulsantiCanale(GetCurrentChannelRowIndexBase0(CHANNELS_ALL))
+        PulsanteAbilitazionePulsantiCanale(IndiceRecordCanaleCorrenteBase0)
 
         ChannelsNavigator.Visible = True
 
@@ -258,11 +258,11 @@ Partial Public Class ChannelsControl
             ' Keeps the same position if it still exists, otherwise the last channel; an empty
             ' table moves nowhere.
             If RowNumberInGrid < DeviceDataSet.Tables("Channels").Rows.Count Then
-                MoveToRecordDB(RowNumberInGrid, False)
+                VisualizzaCanale(RowNumberInGrid, False)
             Else
                 If DeviceDataSet.Tables("Channels").Rows.Count > 0 Then
                     RowNumberInGrid = DeviceDataSet.Tables("Channels").Rows.Count - 1
-                    MoveToRecordDB(RowNumberInGrid, False)
+                    VisualizzaCanale(RowNumberInGrid, False)
 
                 End If
 
@@ -272,7 +272,7 @@ Partial Public Class ChannelsControl
             CorreggiSelezioneVerticalScrollBarDataGridView(CHANNELS_ALL)
             CorreggiRappresentazioneVerticalScrollBarDataGridView(CHANNELS_ALL)
 
-            PulsanteAbilitazionePulsantiCanale(GetCurrentChannelRowIndexBase0(CHANNELS_ALL))
+            PulsanteAbilitazionePulsantiCanale(IndiceRecordCanaleCorrenteBase0)
 
         End If
 

@@ -118,7 +118,7 @@ Partial Public Class ChannelsControl
         ChannelsNavigator_Links.ToolTipText = GetLangItem("frmDeviceEditor", "BUTTON_COMMON_LINKS", Nothing)
         cerca.ToolTipText = GetLangItem("frmDeviceEditor", "TXT35", Nothing)
 
-        ChannelsBar.Init(GetLangItem("frmDeviceEditor", "LABEL_CH_PROPERTYMAINBAND", Nothing), 1.0F, TemaGrafico)
+        ChannelsBar.Init(GetLangItem("frmDeviceEditor", "LABEL_CH_PROPERTYMAINBAND", Nothing), 1.0F, MenuTableCurrentLanguageAsDictionary(SharedVars.ApplicationMenu, "frmDeviceEditor", SharedVars.Extern_LinguaSel))
 
         ' Group keys 0 to 7 follow the order in which groups are built. Item keys are numbered in
         ' tens per group (main below 10, names 15 to 17, engineering 20s, display 30s, logger 40s,
@@ -232,7 +232,7 @@ Partial Public Class ChannelsControl
         End With
 
         Dim NOTESGroupItemsDictionary As New Dictionary(Of Integer, propertyItem)
-        Dim NotesTextBOX As New MultiLineTextBox(TemaGrafico) With {.Name = "Notes"}
+        Dim NotesTextBOX As New MultiLineTextBox(MenuTableCurrentLanguageAsDictionary(SharedVars.ApplicationMenu, "frmDeviceEditor", SharedVars.Extern_LinguaSel)) With {.Name = "Notes"}
         With NotesTextBOX
             .Font = New Font(.Font.FontFamily, .Font.Size * ChannelsBar.FontScale)
         End With
@@ -245,7 +245,7 @@ Partial Public Class ChannelsControl
 
         ' Attached only after AddGroups. Events the bar raises while it is being populated do not
         ' reach EditorIsChanging.
-        AddHandler ChannelsBar.SomethingHasHappened, AddressOf EditorIsChanging
+        AddHandler ChannelsBar.SomethingHasHappened, AddressOf SelectionChangedChannelParameters
 
     End Sub
 

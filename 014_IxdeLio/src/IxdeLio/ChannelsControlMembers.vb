@@ -61,6 +61,19 @@ End Module
 
 Partial Public Class ChannelsControl
 
+    ''' <summary>The property bar's drop-down lists (data types, conversions, corrections, logger sizes), filled from the menu texts.</summary>
+    Private ReadOnly ListaTipiDatoBase0 As New List(Of String)
+    Private ReadOnly ListaConversioniBase0 As New List(Of String)
+    Private ReadOnly ListaCorrezioniBase0 As New List(Of String)
+    Private ReadOnly NByte_Channel_Preload As New List(Of String)
+
+    ''' <summary>Cleared while the search filters the grid's rows.</summary>
+    Private SearchIsEnabled As Boolean = True
+    ''' <summary>The property bar's check boxes write into the channel.</summary>
+    Private PropertyGridEventsEnabled As Boolean = True
+    ''' <summary>Set while a change of the current channel must not run the groups' follow-up.</summary>
+    Private DisabledChangeIndexEvent As Boolean
+
     ''' <summary>The grid and the navigator shown on the device's Channels table.</summary>
     Public Sub RiempiDataGridCanali()
         If ChannelsNavigator.BindingSource Is Nothing OrElse ChannelsNavigator.BindingSource.DataSource IsNot DeviceDataSet Then

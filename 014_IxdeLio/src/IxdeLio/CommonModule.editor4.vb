@@ -77,5 +77,49 @@ Partial Module CommonModule
         GetScalingsControl().AggiornaListaScaling()
     End Sub
 
+    ''' <summary>The panels show the expert fields while the window's expert mode is on.</summary>
+    Public ReadOnly Property ModalitaAvanzata As Boolean
+        Get
+            Return fCLw40Oveky4EmgcmsmN.frmDeviceEditor.ExpertModeActive
+        End Get
+    End Property
+
+    ''' <summary>Editing is allowed when the device list lets this device be changed.</summary>
+    Public ReadOnly Property ModificaAbilitata As Boolean
+        Get
+            Return SharedVars.MyAlterParameter = EvmeLor.AlterDeviceEnum.CanAlterDevice
+        End Get
+    End Property
+
+    ''' <summary>The ASAP3 names are shown for a device whose channels carry them.</summary>
+    Public ReadOnly Property Asap3Abilitato As Boolean
+        Get
+            Return DeviceDataSet.Tables.Contains("Channels") AndAlso DeviceDataSet.Tables("Channels").Columns.Contains("ASAPName")
+        End Get
+    End Property
+
+    ''' <summary>The position of testo in lista (-1 when absent).</summary>
+    Public Function GetIndexOfItemInList(ByVal testo As String, ByVal lista As List(Of String)) As Integer
+        Return lista.IndexOf(testo)
+    End Function
+
+    ''' <summary>
+    ''' The text valore written into column colonna of riga when scrivi and it changed (the device then marked changed);
+    ''' a column of numbers takes only a number: else colore turns red, fuoriLimite is set and nothing is written.
+    ''' </summary>
+    Public Function InserisciValoreNelRecord(ByVal riga As DataRow, ByVal colonna As String, ByRef valore As String, ByVal scrivi As Boolean, ByRef colore As Color, ByRef fuoriLimite As Boolean, ByVal soloVerifica As Boolean, ByVal segnala As Boolean) As Boolean
+        If riga Is Nothing OrElse Not riga.Table.Columns.Contains(colonna) Then Return False
+        Dim tipo As Type = riga.Table.Columns(colonna).DataType
+        Dim numero As Double
+        fuoriLimite = tipo IsNot GetType(String) AndAlso tipo IsNot GetType(Boolean) AndAlso Not Double.TryParse(valore, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, numero)
+        colore = If(fuoriLimite, Color.Red, SystemColors.WindowText)
+        If fuoriLimite Then Return False
+        If scrivi AndAlso Not soloVerifica AndAlso Convert.ToString(riga(colonna), Globalization.CultureInfo.InvariantCulture) <> valore Then
+            riga(colonna) = If(tipo Is GetType(String) OrElse tipo Is GetType(Boolean), CObj(valore), Convert.ChangeType(numero, tipo))
+            SetChangedflag(True)
+        End If
+        Return True
+    End Function
+
 End Module
 End Namespace

@@ -111,7 +111,7 @@ Partial Class frmDeviceEditor
     Private DBEditEnabled As Boolean
     Private EnableAutomaticValidation As Boolean
     Private EventiAbilitati As Boolean
-    Private ExpertModeActive As Boolean
+    Friend ExpertModeActive As Boolean
     Private FeatureAddNewItem As Boolean
     Private FixedInternalNameModified As Boolean
     Private IsElfOriented As Boolean

@@ -273,8 +273,8 @@ Public Class VirtualChannelsControl
                     ' succeeds.
                     If ApertaQualcheFinestra = False Then
                         If INDICE_RECORD_CORRENTE > -1 Then
-                            Call_LeggiPropertyInDeviceEditorCSectionGridView(MODALITA_ESPERTO, DeviceDataSet.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE), OK_leggiCONTROLLO)
-                            CONTROLLA_READ_X1_e_CTRLS_from_Obj(MODALITA_ESPERTO, DeviceDataSet.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE), DeviceDataSet, OK_leggiCONTROLLO)
+                            Call_LeggiPropertyInDeviceEditorCSectionGridView(ModalitaAvanzata, DeviceDataSet.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE), OK_leggiCONTROLLO)
+                            CONTROLLA_READ_X1_e_CTRLS_from_Obj(ModalitaAvanzata, DeviceDataSet.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE), DeviceDataSet, OK_leggiCONTROLLO)
 
                             If OK_leggiCONTROLLO Then
 
@@ -522,7 +522,7 @@ Public Class VirtualChannelsControl
         If Not ApertaQualcheFinestra Then
             OnLostFocusCanDati(ctrl, IndiceRecordCanaleVirtualeCorrenteBase0, "VirtualChannels")
             If Not (IndiceRecordCanaleVirtualeCorrenteBase0 < 0) Then
-                CONTROLLA_SCALATURE_from_Obj(MODALITA_ESPERTO, DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0), DeviceDataSet, OK_leggiCONTROLLO)
+                CONTROLLA_SCALATURE_from_Obj(ModalitaAvanzata, DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0), DeviceDataSet, OK_leggiCONTROLLO)
                 If OK_leggiCONTROLLO Then Record_Corrente(IndiceRecordCanaleVirtualeCorrenteBase0, False)
             End If
         End If
@@ -538,7 +538,7 @@ Public Class VirtualChannelsControl
             If e.KeyCode = Keys.Return Then
                 OnKeyDownCanDati(ctrl, e, IndiceRecordCanaleVirtualeCorrenteBase0, "VirtualChannels")
                 If Not (IndiceRecordCanaleVirtualeCorrenteBase0 < 0) Then
-                    CONTROLLA_SCALATURE_from_Obj(MODALITA_ESPERTO, DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0), DeviceDataSet, OK_leggiCONTROLLO)
+                    CONTROLLA_SCALATURE_from_Obj(ModalitaAvanzata, DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0), DeviceDataSet, OK_leggiCONTROLLO)
                     If OK_leggiCONTROLLO Then Record_Corrente(IndiceRecordCanaleVirtualeCorrenteBase0, False)
                 End If
             End If
@@ -859,7 +859,7 @@ Public Class VirtualChannelsControl
         ' After that, the last row becomes current.
         If contatore_record_Virtualchannels_inseriti > 0 Then
             Form_Build_IMPOSTAZIONI_LINGUA_and_Recipes()
-            Tabs_Translation(MODALITA_ESPERTO)
+            Tabs_Translation(ModalitaAvanzata)
 
             DIM_REALE_TABELLE_IMPOSTAZIONI_LINGUA()
             SetChangedflag(True)
@@ -1162,7 +1162,7 @@ Public Class VirtualChannelsControl
 
         DIM_REALE_TABELLEBase()
         seleziona_dimensioni_datagrand_3colonne_sinistra()
-        If MODALITA_ESPERTO Then DIM_REALE_TABELLEBase()
+        If ModalitaAvanzata Then DIM_REALE_TABELLEBase()
         CorreggiRappresentazioneVerticalScrollBarDataGridView(VIRTUALCHANNELS_ALL)
 
         If DeviceDataSet.Tables("VirtualChannels").Rows.Count > 0 Then Record_Corrente(DeviceDataSet.Tables("VirtualChannels").Rows.Count - 1, False)
@@ -1183,7 +1183,7 @@ Public Class VirtualChannelsControl
             Dim vecchioStatoEdita As Boolean
 
             ' Outside expert mode only the last channel can be deleted.
-            If Not MODALITA_ESPERTO Then
+            If Not ModalitaAvanzata Then
                 If Not (IndiceRecordCanaleVirtualeCorrenteBase0 = DeviceDataSet.Tables("VirtualChannels").Rows.Count - 1) Then
                     Dim parametriMessaggio() As String = {""}
                     Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 29, parametriMessaggio)
@@ -1195,7 +1195,7 @@ Public Class VirtualChannelsControl
             Select_and_Scroll_first_Row(VIRTUALCHANNELS_ALL)
             RecordCorrente = IndiceRecordCanaleVirtualeCorrenteBase0
 
-            If Not MODALITA_ESPERTO Then
+            If Not ModalitaAvanzata Then
                 ELIMINA_CANALE_VIRTUALE(IndiceRecordCanaleVirtualeCorrenteBase0)
             Else
                 Dim parametri() As String = {""}
@@ -1244,7 +1244,7 @@ Public Class VirtualChannelsControl
             SetChangedflag(True)
             DIM_REALE_TABELLEBase()
             Form_Build_IMPOSTAZIONI_LINGUA_and_Recipes()
-            Tabs_Translation(MODALITA_ESPERTO)
+            Tabs_Translation(ModalitaAvanzata)
             CorreggiRappresentazioneVerticalScrollBarDataGridView(VIRTUALCHANNELS_ALL)
 
             ' The same index stays current if it still exists, otherwise the new last row. When
@@ -1272,7 +1272,7 @@ Public Class VirtualChannelsControl
     ''' </summary>
     Private Sub RowEnterAttivo(ByVal rowIndex As Integer)
         If DeviceDataSet.Tables("VirtualChannels").Rows.Count > 0 Then
-            If Not MODALITA_ESPERTO Then
+            If Not ModalitaAvanzata Then
                 If Not (rowIndex = DeviceDataSet.Tables("VirtualChannels").Rows.Count - 1) Then
                     VirtualChannelsNavigator_DeleteItem.Enabled = False
                 Else
@@ -1418,7 +1418,7 @@ Public Class VirtualChannelsControl
                 Next
 
                 ' Each target row is re-read after the copy. The success flag is not checked here.
-                Call_LeggiPropertyInDeviceEditorCSectionGridView(MODALITA_ESPERTO, DeviceDataSet.Tables("VirtualChannels").Rows(rigaDestinazione), OK_leggiCONTROLLO)
+                Call_LeggiPropertyInDeviceEditorCSectionGridView(ModalitaAvanzata, DeviceDataSet.Tables("VirtualChannels").Rows(rigaDestinazione), OK_leggiCONTROLLO)
             Next
 
             SetChangedflag(True)
