@@ -105,7 +105,7 @@ Partial Class frmDeviceEditor
     Private DBEditEnabled As Boolean
     Private EnableAutomaticValidation As Boolean
     Private EventiAbilitati As Boolean
-    Private ExpertModeActive As Boolean
+    Friend ExpertModeActive As Boolean
     Private FeatureAddNewItem As Boolean
     Private FixedInternalNameModified As Boolean
     Private form_already_loaded As Boolean
