@@ -37,6 +37,35 @@ Partial Public Class BpControl
     ''' </summary>
     Public Navigator_inizializzato As Boolean
 
+    ''' <summary>The array panel the control is in: its navigator holds the array row that every kind of control edits.</summary>
+    Private Function DeviceEditor_InstancePtr() As ArrayContainerControl
+        Dim contenitore As Control = Parent
+        While contenitore IsNot Nothing AndAlso TypeOf contenitore IsNot ArrayContainerControl
+            contenitore = contenitore.Parent
+        End While
+        Return DirectCast(contenitore, ArrayContainerControl)
+    End Function
+
+    ''' <summary>
+    ''' The text stored in column colonna of the row, in the column's type (empty: no value); True when the value changed,
+    ''' the device then marked changed when segnaModifica. colore and errore give the item's look: plain, no error.
+    ''' </summary>
+    Private Function ChangeItemValueEx(ByVal riga As DataRow, ByVal colonna As String, ByVal testo As String, ByVal segnaModifica As Boolean, ByRef colore As Color, ByRef errore As Boolean, ByVal forza As Boolean, ByVal silenzioso As Boolean) As Boolean
+        colore = SystemColors.WindowText
+        errore = False
+        If Not riga.Table.Columns.Contains(colonna) Then Return False
+        If Convert.ToString(riga(colonna)) = testo Then Return False
+        riga(colonna) = If(testo = "" AndAlso riga.Table.Columns(colonna).DataType IsNot GetType(String), CObj(DBNull.Value), Convert.ChangeType(testo, riga.Table.Columns(colonna).DataType, Globalization.CultureInfo.InvariantCulture))
+        If segnaModifica Then SetChangedflag(True)
+        Return True
+    End Function
+
+    ''' <summary>The box's text stored in its column (the prefix and the box's name) of the row.</summary>
+    Private Function ChangeItemValueEx(ByVal riga As DataRow, ByVal box As TextBox, ByVal segnaModifica As Boolean, ByVal prefisso As String, ByVal forza As Boolean, ByVal silenzioso As Boolean) As Boolean
+        Dim colore As Color, errore As Boolean
+        Return ChangeItemValueEx(riga, prefisso & box.Name, box.Text, segnaModifica, colore, errore, forza, silenzioso)
+    End Function
+
     Public Sub SetBpAsseCondiviso(ByVal valore As Boolean)
         AsseCondivisoBool = valore
     End Sub
@@ -73,7 +102,7 @@ Partial Public Class BpControl
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
-        InitializeControlandItsControls(Me)
+        ImpostaControllo(Me)
         PrefissoCalibrations = ExtPrefisso
         TipoControllo = Tipo
 
@@ -81,7 +110,7 @@ Partial Public Class BpControl
         ' error first appears.
         old_prefixStatus = True
 
-        Carico_lingua_form(rm, cultureInfo, Me, frmDeviceEditor.Name, True)
+        Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, frmDeviceEditor.Name, True)
 
         '###### Monotonicity ##########################################################################################
         MonoNameList.Clear()
@@ -100,7 +129,7 @@ Partial Public Class BpControl
         MonoIDList.Add(4)
 
         '###### inizialiamo e definiamo la propertycontrol
-        BpBar.Init("", 1.0, PropertyControlFontSize)
+        BpBar.Init("", 1.0, New Dictionary(Of String, String))
         Dim mypropertyGroups As New Dictionary(Of Integer, ValnoTix.Types.propertyGroup)
 
         '###### gruppo principale ######################################################################################
@@ -335,7 +364,7 @@ Partial Public Class BpControl
                                         ' MinEdit and Max.
                                         BpBar.ChangeItem(22, Nothing, NUM_to_STRINGA_decimali_significativi(Me.GetBindingSource.Row(PrefissoCalibrations & "MinEdit"), 10, "."), Nothing, Nothing, Nothing, Nothing, Nothing, Me.GetBindingSource.Row(PrefissoCalibrations & "Min"), Me.GetBindingSource.Row(PrefissoCalibrations & "MaxEdit"), Nothing)
                                         BpBar.ChangeItem(25, Nothing, NUM_to_STRINGA_decimali_significativi(Me.GetBindingSource.Row(PrefissoCalibrations & "MaxEdit"), 10, "."), Nothing, Nothing, Nothing, Nothing, Nothing, Me.GetBindingSource.Row(PrefissoCalibrations & "MinEdit"), Me.GetBindingSource.Row(PrefissoCalibrations & "Max"), Nothing)
-                                        RicaricaBpArray(Me)
+                                        RaiseEvent ReloadArrayItemFromBP()
                                         VerificaMinimoMassimoBP()
                                         mot_to_reload_ig_array = True
                                     End If
@@ -472,9 +501,9 @@ Partial Public Class BpControl
                 End If
 
             Case 1 'TypeSaveParamOnFileBindingSource
-                If DeviceEditorSaveParamOnFile_InstancePtr().MyNavigator.BindingSource IsNot Nothing Then
-                    If DeviceEditorSaveParamOnFile_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
-                        Return DeviceEditorSaveParamOnFile_InstancePtr().MyNavigator.BindingSource.Current
+                If DeviceEditor_InstancePtr().MyNavigator.BindingSource IsNot Nothing Then
+                    If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
+                        Return DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current
                     Else
                         Return Nothing
                     End If
@@ -483,9 +512,9 @@ Partial Public Class BpControl
                 End If
 
             Case 2 'TypeVerifyBoarders
-                If VerifyBoarders_InstancePtr().MyNavigator.BindingSource IsNot Nothing Then
-                    If VerifyBoarders_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
-                        Return VerifyBoarders_InstancePtr().MyNavigator.BindingSource.Current
+                If DeviceEditor_InstancePtr().MyNavigator.BindingSource IsNot Nothing Then
+                    If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
+                        Return DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current
                     Else
                         Return Nothing
                     End If
@@ -494,9 +523,9 @@ Partial Public Class BpControl
                 End If
 
             Case 3 'TypeConfigAssiCondivisi
-                If VerifyCorrCondAx_InstancePtr().MyNavigator.BindingSource IsNot Nothing Then
-                    If VerifyCorrCondAx_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
-                        Return VerifyCorrCondAx_InstancePtr().MyNavigator.BindingSource.Current
+                If DeviceEditor_InstancePtr().MyNavigator.BindingSource IsNot Nothing Then
+                    If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
+                        Return DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current
                     Else
                         Return Nothing
                     End If
@@ -524,7 +553,7 @@ Partial Public Class BpControl
         Dim My_ErrState As Boolean
         If IsTheApplicationConnectedToAnSQLdatabase = True Then
             Dim mylist As New FrmListaStringhePlain
-            Carico_lingua_form(rm, cultureInfo, mylist, "frmListaStringhePlain", True)
+            Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, mylist, "frmListaStringhePlain", True)
             mylist.Text = GetLangItem("frmDeviceEditor", "LISTTITLE_SOURCE")
             mylist.My_MultiSelectFlag = False
             mylist.My_RecordsCount = 0
@@ -606,7 +635,7 @@ Partial Public Class BpControl
 
                 Dim myownrequester As String() = New String() {}
 
-                Dim mystringa As String = RichiediStringaTestuale(rm, rmMsg, cultureInfo, 20, myownrequester, mytestvar, "0123456789", TestBoolean, False)
+                Dim mystringa As String = RichiediStringaTestuale(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 20, myownrequester, mytestvar, "0123456789", TestBoolean, False)
                 If TestBoolean Then Exit Sub
 
                 If Trim(mystringa) <> "" Then
@@ -631,16 +660,16 @@ Partial Public Class BpControl
                         ChangeItemValueEx(DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, PrefissoCalibrations & "ReferenceChannel", ReferenceChannelBoxText, False, My_Color, My_ErrState, False, False)
                     End If
                 Case 1
-                    If DeviceEditorSaveParamOnFile_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
-                        ChangeItemValueEx(DirectCast(DeviceEditorSaveParamOnFile_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, PrefissoCalibrations & "ReferenceChannel", ReferenceChannelBoxText, False, My_Color, My_ErrState, False, False)
+                    If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
+                        ChangeItemValueEx(DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, PrefissoCalibrations & "ReferenceChannel", ReferenceChannelBoxText, False, My_Color, My_ErrState, False, False)
                     End If
                 Case 2
-                    If VerifyBoarders_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
-                        ChangeItemValueEx(DirectCast(VerifyBoarders_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, PrefissoCalibrations & "ReferenceChannel", ReferenceChannelBoxText, False, My_Color, My_ErrState, False, False)
+                    If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
+                        ChangeItemValueEx(DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, PrefissoCalibrations & "ReferenceChannel", ReferenceChannelBoxText, False, My_Color, My_ErrState, False, False)
                     End If
                 Case 3
-                    If VerifyCorrCondAx_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
-                        ChangeItemValueEx(DirectCast(VerifyCorrCondAx_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, PrefissoCalibrations & "ReferenceChannel", ReferenceChannelBoxText, False, My_Color, My_ErrState, False, False)
+                    If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
+                        ChangeItemValueEx(DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, PrefissoCalibrations & "ReferenceChannel", ReferenceChannelBoxText, False, My_Color, My_ErrState, False, False)
                     End If
             End Select
 
@@ -679,16 +708,16 @@ Partial Public Class BpControl
                         ChangeItemValueEx(DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, PrefissoCalibrations + "ReferenceChannel", ReferenceChannelBoxText, False, My_Color, My_ErrState, False, False)
                     End If
                 Case 1
-                    If DeviceEditorSaveParamOnFile_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
-                        ChangeItemValueEx(DirectCast(DeviceEditorSaveParamOnFile_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, PrefissoCalibrations + "ReferenceChannel", ReferenceChannelBoxText, False, My_Color, My_ErrState, False, False)
+                    If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
+                        ChangeItemValueEx(DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, PrefissoCalibrations + "ReferenceChannel", ReferenceChannelBoxText, False, My_Color, My_ErrState, False, False)
                     End If
                 Case 2
-                    If VerifyBoarders_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
-                        ChangeItemValueEx(DirectCast(VerifyBoarders_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, PrefissoCalibrations + "ReferenceChannel", ReferenceChannelBoxText, False, My_Color, My_ErrState, False, False)
+                    If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
+                        ChangeItemValueEx(DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, PrefissoCalibrations + "ReferenceChannel", ReferenceChannelBoxText, False, My_Color, My_ErrState, False, False)
                     End If
                 Case 3
-                    If VerifyCorrCondAx_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
-                        ChangeItemValueEx(DirectCast(VerifyCorrCondAx_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, PrefissoCalibrations + "ReferenceChannel", ReferenceChannelBoxText, False, My_Color, My_ErrState, False, False)
+                    If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
+                        ChangeItemValueEx(DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, PrefissoCalibrations + "ReferenceChannel", ReferenceChannelBoxText, False, My_Color, My_ErrState, False, False)
                     End If
             End Select
         End If
@@ -708,14 +737,14 @@ Partial Public Class BpControl
                 If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current Is Nothing Then Exit Sub
                 rowofcurrent = DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row
             Case 1 'SaveParam
-                If DeviceEditorSaveParamOnFile_InstancePtr().MyNavigator.BindingSource.Current Is Nothing Then Exit Sub
-                rowofcurrent = DirectCast(DeviceEditorSaveParamOnFile_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row
+                If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current Is Nothing Then Exit Sub
+                rowofcurrent = DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row
             Case 2 'Verifica bordi/correlazioni
-                If VerifyBoarders_InstancePtr().MyNavigator.BindingSource.Current Is Nothing Then Exit Sub
-                rowofcurrent = DirectCast(VerifyBoarders_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row
+                If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current Is Nothing Then Exit Sub
+                rowofcurrent = DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row
             Case 3 'Configurazione assi condivise
-                If VerifyCorrCondAx_InstancePtr().MyNavigator.BindingSource.Current Is Nothing Then Exit Sub
-                rowofcurrent = DirectCast(VerifyCorrCondAx_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row
+                If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current Is Nothing Then Exit Sub
+                rowofcurrent = DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row
         End Select
 
         ' Each of these four columns must hold a number. A DBNull value fails the conversion to
@@ -811,16 +840,16 @@ Partial Public Class BpControl
                                 ChangeItemValueEx(DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, DirectCast(sender, System.Windows.Forms.TextBox), False, Me.PrefissoCalibrations, False, False)
                             End If
                         Case 1
-                            If DeviceEditorSaveParamOnFile_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
-                                ChangeItemValueEx(DirectCast(DeviceEditorSaveParamOnFile_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, DirectCast(sender, System.Windows.Forms.TextBox), False, Me.PrefissoCalibrations, False, False)
+                            If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
+                                ChangeItemValueEx(DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, DirectCast(sender, System.Windows.Forms.TextBox), False, Me.PrefissoCalibrations, False, False)
                             End If
                         Case 2
-                            If VerifyBoarders_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
-                                ChangeItemValueEx(DirectCast(VerifyBoarders_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, DirectCast(sender, System.Windows.Forms.TextBox), False, Me.PrefissoCalibrations, False, False)
+                            If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
+                                ChangeItemValueEx(DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, DirectCast(sender, System.Windows.Forms.TextBox), False, Me.PrefissoCalibrations, False, False)
                             End If
                         Case 3
-                            If VerifyCorrCondAx_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
-                                ChangeItemValueEx(DirectCast(VerifyCorrCondAx_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, DirectCast(sender, System.Windows.Forms.TextBox), False, Me.PrefissoCalibrations, False, False)
+                            If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
+                                ChangeItemValueEx(DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, DirectCast(sender, System.Windows.Forms.TextBox), False, Me.PrefissoCalibrations, False, False)
                             End If
                     End Select
                 End If
@@ -856,9 +885,9 @@ Partial Public Class BpControl
                     a_x_scalingid = formula_asse_condiviso
                 End If
             Case 1 'TypeSaveParamOnFileBindingSource
-                If DeviceEditorSaveParamOnFile_InstancePtr().MyNavigator.BindingSource.Current Is Nothing Then Exit Sub
+                If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current Is Nothing Then Exit Sub
 
-                Dim fattorefinalerow As DataRow = DirectCast(DeviceEditorSaveParamOnFile_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row
+                Dim fattorefinalerow As DataRow = DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row
 
                 Dim prefisso As String = ""
                 ' For control types 1 and 2, the IDs come from the row returned by GetLegacyRow,
@@ -877,9 +906,9 @@ Partial Public Class BpControl
                 End If
 
             Case 2 'VerifyBoarders
-                If VerifyBoarders_InstancePtr().MyNavigator.BindingSource.Current Is Nothing Then Exit Sub
+                If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current Is Nothing Then Exit Sub
 
-                Dim fattorefinalerow As DataRow = DirectCast(VerifyBoarders_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row
+                Dim fattorefinalerow As DataRow = DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row
 
                 Dim prefisso As String = ""
                 Dim fattorefinalerow_legacy As DataRow = GetLegacyRow(fattorefinalerow, Me.PrefissoCalibrations, prefisso)
@@ -895,9 +924,9 @@ Partial Public Class BpControl
                 End If
 
             Case 3 'Configurazione assi condivisi
-                If VerifyCorrCondAx_InstancePtr().MyNavigator.BindingSource.Current Is Nothing Then Exit Sub
-                a_x_scalingid = DirectCast(VerifyCorrCondAx_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row(PrefissoCalibrations & "ScalingID")
-                Dim formula_asse_condiviso As String = DirectCast(VerifyCorrCondAx_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row(PrefissoCalibrations & "FormulaID")
+                If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current Is Nothing Then Exit Sub
+                a_x_scalingid = DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row(PrefissoCalibrations & "ScalingID")
+                Dim formula_asse_condiviso As String = DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row(PrefissoCalibrations & "FormulaID")
                 If formula_asse_condiviso <> "" Then
                     a_x_scalingid = formula_asse_condiviso
                 End If
@@ -1085,15 +1114,15 @@ Partial Public Class BpControl
                 If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current Is Nothing Then Exit Sub
                 drv_row_corrente = DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row
             Case 1 'SaveParam
-                If DeviceEditorSaveParamOnFile_InstancePtr().MyNavigator.BindingSource.Current Is Nothing Then Exit Sub
-                drv_row_corrente = DirectCast(DeviceEditorSaveParamOnFile_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row
+                If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current Is Nothing Then Exit Sub
+                drv_row_corrente = DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row
             Case 2 'Verifica bordi/correlazioni
-                If VerifyBoarders_InstancePtr().MyNavigator.BindingSource.Current Is Nothing Then Exit Sub
-                drv_row_corrente = DirectCast(VerifyBoarders_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row
+                If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current Is Nothing Then Exit Sub
+                drv_row_corrente = DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row
 
             Case 3 'Configurazione assi condivisi
-                If VerifyCorrCondAx_InstancePtr().MyNavigator.BindingSource.Current Is Nothing Then Exit Sub
-                drv_row_corrente = DirectCast(VerifyCorrCondAx_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row
+                If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current Is Nothing Then Exit Sub
+                drv_row_corrente = DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row
         End Select
 
         Dim is_equispaced As Boolean = False
@@ -1158,20 +1187,20 @@ Partial Public Class BpControl
         If Me.CurrentBPUsesFormula() = False Then
             frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageScalings")
             Dim x As Integer
-            For x = 0 To Scalings_InstancePtr().ScalingsNavigator.BindingSource.Count - 1
-                Dim currentcmdsqlrow As DataRow = DirectCast(Scalings_InstancePtr().ScalingsNavigator.BindingSource.List(x), DataRowView).Row
+            For x = 0 To GetScalingsControl().ScalingsNavigator.BindingSource.Count - 1
+                Dim currentcmdsqlrow As DataRow = DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.List(x), DataRowView).Row
                 If CStr(currentcmdsqlrow.Item("ID")) = idora Then
-                    Scalings_InstancePtr().ScalingsNavigator.BindingSource.Position = x
+                    GetScalingsControl().ScalingsNavigator.BindingSource.Position = x
                     Exit For
                 End If
             Next
         Else
             frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationFormulas")
             Dim x As Integer
-            For x = 0 To Formulas_InstancePtr().Formulas_Navigator.BindingSource.Count - 1
-                Dim currentcmdsqlrow As DataRow = DirectCast(Formulas_InstancePtr().Formulas_Navigator.BindingSource.List(x), DataRowView).Row
+            For x = 0 To GetFormulasControl().Formulas_Navigator.BindingSource.Count - 1
+                Dim currentcmdsqlrow As DataRow = DirectCast(GetFormulasControl().Formulas_Navigator.BindingSource.List(x), DataRowView).Row
                 If CStr(currentcmdsqlrow.Item("ID")) = idora Then
-                    Formulas_InstancePtr().Formulas_Navigator.BindingSource.Position = x
+                    GetFormulasControl().Formulas_Navigator.BindingSource.Position = x
                     Exit For
                 End If
             Next
@@ -1244,7 +1273,7 @@ Partial Public Class BpControl
         Dim My_ErrState As Boolean
         If IsTheApplicationConnectedToAnSQLdatabase = True Then
             Dim mylist As New FrmListaStringhePlain
-            Carico_lingua_form(rm, cultureInfo, mylist, "frmListaStringhePlain", True)
+            Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, mylist, "frmListaStringhePlain", True)
             mylist.Text = GetLangItem("frmDeviceEditor", "LISTTITLE_SHAREDAXIS")
             mylist.My_MultiSelectFlag = False
             mylist.My_RecordsCount = 0
@@ -1296,21 +1325,19 @@ Partial Public Class BpControl
         If StopBuildingForm = False Then
             Select Case Me.TipoControllo
                 Case 1
-                    If DeviceEditorSaveParamOnFile_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
-                        ChangeItemValueEx(DirectCast(DeviceEditorSaveParamOnFile_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, PrefissoCalibrations & "FactoryName", FactoryNameText, False, My_Color, My_ErrState, False, False)
-                        DeviceEditorSaveParamOnFile_InstancePtr().AggiornaVariabiliModificabiliBpArray(Me, PrefissoCalibrations)
-                        RicaricaBpArray(Me)
-                        RicaricaEntryForm(Me)
+                    If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
+                        ChangeItemValueEx(DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, PrefissoCalibrations & "FactoryName", FactoryNameText, False, My_Color, My_ErrState, False, False)
+                        DeviceEditor_InstancePtr().AggiornaVariabiliModificabiliBpArray(Me, PrefissoCalibrations)
+                        RaiseEvent ReloadArrayItemFromBP()
                         ' Raised every time a shared axis is applied to the row, whether or not
                         ' the count differs.
                         RaiseEvent BPCountChanged()
                     End If
                 Case 2
-                    If VerifyBoarders_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
-                        ChangeItemValueEx(DirectCast(VerifyBoarders_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, PrefissoCalibrations & "FactoryName", FactoryNameText, False, My_Color, My_ErrState, False, False)
-                        VerifyBoarders_InstancePtr().AggiornaVariabiliModificabiliBpArray(Me, PrefissoCalibrations)
-                        RicaricaBpArray(Me)
-                        RicaricaEntryForm(Me)
+                    If DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current IsNot Nothing Then
+                        ChangeItemValueEx(DirectCast(DeviceEditor_InstancePtr().MyNavigator.BindingSource.Current, DataRowView).Row, PrefissoCalibrations & "FactoryName", FactoryNameText, False, My_Color, My_ErrState, False, False)
+                        DeviceEditor_InstancePtr().AggiornaVariabiliModificabiliBpArray(Me, PrefissoCalibrations)
+                        RaiseEvent ReloadArrayItemFromBP()
                         RaiseEvent BPCountChanged()
                     End If
             End Select
@@ -1336,10 +1363,10 @@ Partial Public Class BpControl
     Private Sub VaiAllIncrement(ByRef e As String)
         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageIncrements")
         Dim x As Integer
-        For x = 0 To Increments_InstancePtr().IncrementsNavigator.BindingSource.Count - 1
-            Dim currentcmdsqlrow As DataRow = DirectCast(Increments_InstancePtr().IncrementsNavigator.BindingSource.List(x), DataRowView).Row
+        For x = 0 To GetIncrementsControl().IncrementsNavigator.BindingSource.Count - 1
+            Dim currentcmdsqlrow As DataRow = DirectCast(GetIncrementsControl().IncrementsNavigator.BindingSource.List(x), DataRowView).Row
             If CStr(currentcmdsqlrow.Item("ID")) = e Then
-                Increments_InstancePtr().IncrementsNavigator.BindingSource.Position = x
+                GetIncrementsControl().IncrementsNavigator.BindingSource.Position = x
                 Exit For
             End If
         Next
@@ -1386,11 +1413,11 @@ Partial Public Class BpControl
             Case 0 'TypeBreakPointMain
                 xbindingsourceatualmenteattiva = DeviceEditor_InstancePtr().MyNavigator
             Case 1 'TypeSaveParamOnFileBindingSource
-                xbindingsourceatualmenteattiva = DeviceEditorSaveParamOnFile_InstancePtr().MyNavigator
+                xbindingsourceatualmenteattiva = DeviceEditor_InstancePtr().MyNavigator
             Case 2 'VerifyBoarders
-                xbindingsourceatualmenteattiva = VerifyBoarders_InstancePtr().MyNavigator
+                xbindingsourceatualmenteattiva = DeviceEditor_InstancePtr().MyNavigator
             Case 3 'Configurazione assi condivisi
-                xbindingsourceatualmenteattiva = VerifyCorrCondAx_InstancePtr().MyNavigator
+                xbindingsourceatualmenteattiva = DeviceEditor_InstancePtr().MyNavigator
         End Select
 
         If Not xbindingsourceatualmenteattiva Is Nothing Then
@@ -1449,11 +1476,11 @@ Partial Public Class BpControl
                 Case 0 'TypeBreakPointMain
                     bak_mybindingnavigator = DeviceEditor_InstancePtr().MyNavigator
                 Case 1 'TypeSaveParamOnFileBindingSource
-                    bak_mybindingnavigator = DeviceEditorSaveParamOnFile_InstancePtr().MyNavigator
+                    bak_mybindingnavigator = DeviceEditor_InstancePtr().MyNavigator
                 Case 2 'VerifyBoarders
-                    bak_mybindingnavigator = VerifyBoarders_InstancePtr().MyNavigator
+                    bak_mybindingnavigator = DeviceEditor_InstancePtr().MyNavigator
                 Case 3 'Configurazione Assi Condivisi
-                    bak_mybindingnavigator = VerifyCorrCondAx_InstancePtr().MyNavigator
+                    bak_mybindingnavigator = DeviceEditor_InstancePtr().MyNavigator
             End Select
 
             If Not bak_mybindingnavigator Is Nothing Then
