@@ -316,9 +316,9 @@ Public Class FrmListaOggettiDaEreditare
             ' Each language has its own VarNameL<k> and DescL<k> row. When FilterVarDescLan is on,
             ' only the rows for the current LanguageCoding stay visible, and visible labels lose
             ' their colon.
-            For k = 0 To UBound(SylkPages)
+            For k = 0 To UBound(SharedVars.LanguageNames)
                 If CType(ListaCampiDataGrid.Rows(i).Cells("Name").Value, String) = VARNAMEL & k.ToString.Trim Then
-                    If (k <> BRISATIXSystemCoding.LanguageCoding) And BRISATIXSystemCoding.FilterVarDescLan Then
+                    If (k <> SharedVars.extern_Selected_Language) And BRISATIXSystemCoding.FilterVarDescLan Then
                         ListaCampiDataGrid.Rows(i).Visible = False
                     Else
                         ListaCampiDataGrid.Rows(i).Cells("TranslatedName").Value = CType(ListaCampiDataGrid.Rows(i).Cells("TranslatedName").Value, String).Replace(":", "")
@@ -326,9 +326,9 @@ Public Class FrmListaOggettiDaEreditare
                 End If
             Next
             VARNAMEL = "DescL"
-            For k = 0 To UBound(SylkPages)
+            For k = 0 To UBound(SharedVars.LanguageNames)
                 If CType(ListaCampiDataGrid.Rows(i).Cells("Name").Value, String) = VARNAMEL & k.ToString.Trim Then
-                    If (k <> BRISATIXSystemCoding.LanguageCoding) And BRISATIXSystemCoding.FilterVarDescLan Then
+                    If (k <> SharedVars.extern_Selected_Language) And BRISATIXSystemCoding.FilterVarDescLan Then
                         ListaCampiDataGrid.Rows(i).Visible = False
                     Else
                         ListaCampiDataGrid.Rows(i).Cells("TranslatedName").Value = CType(ListaCampiDataGrid.Rows(i).Cells("TranslatedName").Value, String).Replace(":", "")
@@ -381,10 +381,10 @@ Public Class FrmListaOggettiDaEreditare
                                 Dim VU As Integer = [ctype] And &HFF
                                 Dim Conv As Integer = ([ctype] \ 256) And &HFF
                                 Dim VUStr As String = ""
-                                VUStr &= GetMenuItem(MenuDataModule.DCT_CONST, "frmDeviceEditor", cDecodedTextFiled, "LISTDTYPE" & Trim(Str(VU)))
+                                VUStr &= GetLangItem("frmDeviceEditor", "LISTDTYPE" & Trim(Str(VU)))
                                 Dim convstr As String
                                 Dim yeah As Boolean
-                                convstr = GetMenuItem(MenuDataModule.DCT_CONST, "frmDeviceEditor", cDecodedTextFiled, "LISTCONV" & Trim(Str(Conv)))
+                                convstr = GetLangItem("frmDeviceEditor", "LISTCONV" & Trim(Str(Conv)))
                                 If yeah Then
                                     VUStr &= " - " & convstr
                                 End If
@@ -419,21 +419,27 @@ Public Class FrmListaOggettiDaEreditare
 
     Private Sub FrmListaOggettiDaEreditare_Load(eventSender As Object, eventArgs As System.EventArgs) Handles Me.Load
         AddHandler RICERCATO.Control.PreviewKeyDown, AddressOf CR_EndEdit
-        RICERCATO.ToolTipText = TooltipRicerca
+        RICERCATO.ToolTipText = SearchToolTipText
         ' The grids must be loaded before RefreshCampi reads their rows. The flag is set only
         ' afterwards, so selection events raised during loading are ignored.
-        CaricaFormEGriglia(Me)
+        CaricaCampi()
+        CaricaValoriEreditari()
         RefreshCampi()
         formcaricato = True
         ' A non-empty My_SourceName set by the caller preselects the first matching record.
         If My_SourceName <> "" Then
-            RicercaSecca_Eredita(Riconoscimento_Caratteri_Jolly_Lowlevel(UCase(Trim(My_SourceName))))
+            RicercaSecca_Eredita(LikeStringWildcardsPlain(UCase(Trim(My_SourceName))))
         End If
     End Sub
+    ''' <summary>Enter in the search box reaches its KeyDown (the search) instead of the form's buttons.</summary>
+    Private Sub CR_EndEdit(sender As Object, e As PreviewKeyDownEventArgs)
+        If e.KeyCode = Keys.Enter Then e.IsInputKey = True
+    End Sub
+
     Private Sub RICERCATO_KeyDown(sender As Object, e As KeyEventArgs) Handles RICERCATO.KeyDown
         Select Case e.KeyCode
             Case Keys.Enter
-                RicercaSecca_Eredita(Riconoscimento_Caratteri_Jolly_Lowlevel(UCase(Trim(RICERCATO.Text))))
+                RicercaSecca_Eredita(LikeStringWildcardsPlain(UCase(Trim(RICERCATO.Text))))
             Case Else
         End Select
     End Sub
@@ -516,7 +522,7 @@ fine:
     Private Sub TimerChiusura_Tick(sender As Object, e As EventArgs) Handles TimerChiusura.Tick
         ' Every 250 ms the form checks the shared close flag. Any error raised by Close is
         ' ignored.
-        If CM.CloseActivedFrm Then
+        If ClosingApplication Then
             Try
                 Me.Close()
             Catch ex As Exception

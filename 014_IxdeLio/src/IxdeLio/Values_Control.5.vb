@@ -17,11 +17,11 @@ Partial Public Class Values_Control
         If Riga.Table.Columns.Contains("NByte") And Riga.Table.Columns.Contains("NByteSingleValue") Then
             Select Case CInt(Riga.Item("Type"))
                 Case 9
-                    If CInt(Riga.Item("NByte")) <> 0 Then Riga.Item("NByte") = 0 : CambioCalibrationValues(True) : CambiamentoFatto = True
+                    If CInt(Riga.Item("NByte")) <> 0 Then Riga.Item("NByte") = 0 : SetChangedflag(True) : CambiamentoFatto = True
                     NBYTEOriginale = CInt(Riga.Item("NByte"))
                     If CInt(Riga.Item("NByteSingleValue")) <> NBYTEOriginale Then
                         Riga.Item("NByteSingleValue") = NBYTEOriginale
-                        CambioCalibrationValues(True)
+                        SetChangedflag(True)
                     End If
                     ' For Type 9 the reload and limit refresh run every time, even when nothing
                     ' changed.
@@ -35,20 +35,20 @@ Partial Public Class Values_Control
                 Case = 1
                     ' In ELF-only mode a row with an empty Address gets NByte 0.
                     If OnlyELFSections And StringaNonNull(Riga, "Address") = "" Then
-                        If CInt(Riga.Item("NByte")) <> 0 Then Riga.Item("NByte") = 0 : CambioCalibrationValues(True) : CambiamentoFatto = True
+                        If CInt(Riga.Item("NByte")) <> 0 Then Riga.Item("NByte") = 0 : SetChangedflag(True) : CambiamentoFatto = True
                     Else
                         ' A non-ELF Type 1 value must be 1, 2 or 4 bytes wide. Any other width,
                         ' including 0, is reset to 1.
                         If CInt(Riga.Item("NByte")) <> 1 And CInt(Riga.Item("NByte")) <> 2 And CInt(Riga.Item("NByte")) <> 4 Then
                             Riga.Item("NByte") = 1
-                            CambioCalibrationValues(True)
+                            SetChangedflag(True)
                             CambiamentoFatto = True
                         End If
                     End If
                     NBYTEOriginale = CInt(Riga.Item("NByte"))
                     If CInt(Riga.Item("NByteSingleValue")) <> NBYTEOriginale Then
                         Riga.Item("NByteSingleValue") = NBYTEOriginale
-                        CambioCalibrationValues(True)
+                        SetChangedflag(True)
                         Carica_DatiFω(Riga)
                         ValuesBar.ChangeItem(21, , NUM_to_STRINGA_decimali_significativi(DirectCast(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_Min"), 10, "."))
                         ValuesBar.ChangeItem(26, , NUM_to_STRINGA_decimali_significativi(DirectCast(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_Max"), 10, "."))
@@ -57,20 +57,20 @@ Partial Public Class Values_Control
                     End If
                 Case 10
                     If OnlyELFSections And StringaNonNull(Riga, "Address") = "" Then
-                        If CInt(Riga.Item("NByte")) <> 0 Then Riga.Item("NByte") = 0 : CambioCalibrationValues(True) : CambiamentoFatto = True
+                        If CInt(Riga.Item("NByte")) <> 0 Then Riga.Item("NByte") = 0 : SetChangedflag(True) : CambiamentoFatto = True
                     Else
                         ' A Type 10 value is always exactly 2 bytes unless it has no address in
                         ' ELF-only mode.
                         If CInt(Riga.Item("NByte")) <> 2 Then
                             Riga.Item("NByte") = 2
-                            CambioCalibrationValues(True)
+                            SetChangedflag(True)
                             CambiamentoFatto = True
                         End If
                     End If
                     NBYTEOriginale = CInt(Riga.Item("NByte"))
                     If CInt(Riga.Item("NByteSingleValue")) <> NBYTEOriginale Then
                         Riga.Item("NByteSingleValue") = NBYTEOriginale
-                        CambioCalibrationValues(True)
+                        SetChangedflag(True)
                         Carica_DatiFω(Riga)
                         ValuesBar.ChangeItem(21, , NUM_to_STRINGA_decimali_significativi(DirectCast(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_Min"), 10, "."))
                         ValuesBar.ChangeItem(26, , NUM_to_STRINGA_decimali_significativi(DirectCast(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_Max"), 10, "."))
@@ -79,16 +79,16 @@ Partial Public Class Values_Control
                     End If
                 Case 6, 50
                     If OnlyELFSections And StringaNonNull(Riga, "Address") = "" Then
-                        If CInt(Riga.Item("NByte")) <> 0 Then Riga.Item("NByte") = 0 : CambioCalibrationValues(True) : CambiamentoFatto = True
+                        If CInt(Riga.Item("NByte")) <> 0 Then Riga.Item("NByte") = 0 : SetChangedflag(True) : CambiamentoFatto = True
                     Else
                         ' Types 6 and 50 keep any NByte of 1 or more, but their single-value size
                         ' is always 1, independent of NByte.
-                        If CInt(Riga.Item("NByte")) < 1 Then Riga.Item("NByte") = 1 : CambioCalibrationValues(True) : CambiamentoFatto = True
+                        If CInt(Riga.Item("NByte")) < 1 Then Riga.Item("NByte") = 1 : SetChangedflag(True) : CambiamentoFatto = True
                     End If
                     NBYTEOriginale = CInt(Riga.Item("NByte"))
                     If CInt(Riga.Item("NByteSingleValue")) <> 1 Then
                         Riga.Item("NByteSingleValue") = 1
-                        CambioCalibrationValues(True)
+                        SetChangedflag(True)
                         Carica_DatiFω(Riga)
                         ValuesBar.ChangeItem(21, , NUM_to_STRINGA_decimali_significativi(DirectCast(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_Min"), 10, "."))
                         ValuesBar.ChangeItem(26, , NUM_to_STRINGA_decimali_significativi(DirectCast(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_Max"), 10, "."))
@@ -195,7 +195,7 @@ Partial Public Class Values_Control
                     SortDataTable(ORDERED_DATATABLE, datapropertyname, " ASC")
                     DeviceDataSet.Tables("CalibrationValues").Clear()
                     CopyTables(ORDERED_DATATABLE, DeviceDataSet.Tables("CalibrationValues"), "")
-                    CambioCalibrationValues(True)
+                    SetChangedflag(True)
                     ' The re-added rows are marked unchanged, while CambioCalibrationValues has
                     ' already recorded the modification.
                     DeviceDataSet.Tables("CalibrationValues").AcceptChanges()
@@ -322,7 +322,7 @@ Partial Public Class Values_Control
                     ' actually written.
                     If VariablesChanged Then
                         DeviceDataSet.Tables("CalibrationValues").AcceptChanges()
-                        CambioCalibrationValues(True)
+                        SetChangedflag(True)
                         VisualizzaNPartNumerToolstrip()
                     End If
                     Cursor.Current = Cursors.Default

@@ -63,20 +63,20 @@ ActualDeviceEdited, ActualPURText,
         If lista.My_Dataset.Tables.Count = 0 Then lista.My_Dataset.Tables.Add("Tabella" & "0")
         lista.My_Rowfilter = ""
 
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("_isUsed", TipoCampo.Booleano))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Index", TipoCampo.NumeroIntero))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Livello", TipoCampo.Testo))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Static", TipoCampo.Booleano))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Module", TipoCampo.Testo))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Function", TipoCampo.Testo))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Name", TipoCampo.Testo))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Address", TipoCampo.Testo))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Size", TipoCampo.NumeroIntero))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("NByteSingleValue", TipoCampo.NumeroIntero))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("ELFVarType", TipoCampo.NumeroByte, 0)) 'può essere none unknown char int
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("First", TipoCampo.Booleano))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("FullName", TipoCampo.Testo))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("StructuredVariables", TipoCampo.Booleano))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("_isUsed", TyDataColumn.BooleanType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Index", TyDataColumn.IntType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Livello", TyDataColumn.StringType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Static", TyDataColumn.BooleanType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Module", TyDataColumn.StringType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Function", TyDataColumn.StringType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Name", TyDataColumn.StringType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Address", TyDataColumn.StringType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Size", TyDataColumn.IntType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("NByteSingleValue", TyDataColumn.IntType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("ELFVarType", TyDataColumn.ByteType, 0)) 'può essere none unknown char int
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("First", TyDataColumn.BooleanType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("FullName", TyDataColumn.StringType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("StructuredVariables", TyDataColumn.BooleanType))
 
         lista.My_ColumnNameToSort = "Address"
         ' Nine columns are shown. Index 0 holds the data column name and index 1 its header text.
