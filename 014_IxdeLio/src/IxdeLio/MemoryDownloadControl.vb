@@ -6,6 +6,7 @@ Partial Public Class MemoryDownloadControl
     Private ToolTip1 As System.Windows.Forms.ToolTip
 
     Private Pointer As Integer
+    Private AllowDataLoading As Boolean
 
     Public Sub LeggiValoriRecordMemoryDownload()
 
@@ -63,7 +64,7 @@ Partial Public Class MemoryDownloadControl
                 Value_XA_StartAddress.Text = SourceRow("XA_StartAddress")
                 ' Each load replaces the constructor's OLNYDECIMAL tip with the address text plus
                 ' the XA text.
-                ToolTip1.SetToolTip(Value_XA_StartAddress, Gestione_ToolTip(tmpStringa, tmpPage, tmpGridIndex, "ADDRESS", Nothing) & vbCrLf & vbCrLf & Gestione_ToolTip(tmpStringa, tmpPage, tmpGridIndex, "XA_TOOLTIP", Nothing))
+                ToolTip1.SetToolTip(Value_XA_StartAddress, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "ADDRESS", Nothing) & vbCrLf & vbCrLf & Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP", Nothing))
                 Value_Description.Text = SourceRow("Description")
 
                 Value_Type.Text = SourceRow("Type")
@@ -99,7 +100,7 @@ Partial Public Class MemoryDownloadControl
         AddHandler Value_XA_StartAddress.DoubleClick, AddressOf Value_XA_StartAddress_DoubleClick
         AddHandler Value_XA_StartAddress.KeyDown, AddressOf Value_XA_StartAddress_KeyDown
 
-        Carico_lingua_form(tmpStringa, tmpPage, Me, "frmDeviceEditor")
+        Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, "frmDeviceEditor")
 
         ' Setup ToolTip
         Me.ToolTip1 = New System.Windows.Forms.ToolTip()
@@ -119,8 +120,11 @@ Partial Public Class MemoryDownloadControl
 
 
         ' Prepare ToolTip text
-        Me.ToolTip1.SetToolTip(Me.Value_XA_StartAddress, Gestione_ToolTip(tmpStringa, tmpPage, tmpGridIndex, "OLNYDECIMAL", Nothing))
+        Me.ToolTip1.SetToolTip(Me.Value_XA_StartAddress, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "OLNYDECIMAL", Nothing))
 
+        ' From here on the records are read into the boxes and what is typed is stored.
+        AllowDataLoading = True
+        AllowUserInteraction = True
     End Sub
     Private Sub Value_XA_StartAddress_MouseEnter(ByVal sender As Object, ByVal e As EventArgs)
 
@@ -154,13 +158,13 @@ Partial Public Class MemoryDownloadControl
 
         newTag = CType(sender, TextBox).Text
 
-        ' An address rejected by VerificaIndirizzoAscii turns the box red and is not passed on to
+        ' An address rejected by checkValueRule turns the box red and is not passed on to
         ' be stored.
-        If VerificaIndirizzoAscii(newTag, False, True, False, False, False, "") = False Then
+        If checkValueRule(newTag, False, True, False, False, False, "") = False Then
             CType(sender, TextBox).BackColor = Color.Red
         Else
             CType(sender, TextBox).BackColor = Color.White
-            ControlloCorrettezzaTestoTextBox(CType(sender, TextBox), Pointer, "TabDownloadAddresses")
+            CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), Pointer, "TabDownloadAddresses")
 
         End If
 
@@ -171,7 +175,7 @@ Partial Public Class MemoryDownloadControl
 
         If AllowUserInteraction = False Then Exit Sub
 
-        ComboNavigatorKeyDown(CType(sender, TextBox), e, Pointer, "TabDownloadAddresses")
+        CommonModule1.TextBoxKeyDownHandler(CType(sender, TextBox), e, Pointer, "TabDownloadAddresses")
 
     End Sub
     Private Sub Value_XA_StartAddress_DoubleClick(ByVal sender As Object, ByVal e As EventArgs)
@@ -203,7 +207,7 @@ Partial Public Class MemoryDownloadControl
 
         If AllowUserInteraction = False Then Exit Sub
 
-        ControlloCorrettezzaTestoTextBoxLostFocus(CType(sender, TextBox), Pointer, "TabDownloadAddresses")
+        CommonModule1.TextBoxLostFocusHandler(CType(sender, TextBox), Pointer, "TabDownloadAddresses")
 
     End Sub
 
@@ -234,7 +238,7 @@ Partial Public Class MemoryDownloadControl
 
         If AllowUserInteraction = False Then Exit Sub
 
-        ComboNavigatorKeyDown(CType(sender, TextBox), e, Pointer, "TabDownloadAddresses")
+        CommonModule1.TextBoxKeyDownHandler(CType(sender, TextBox), e, Pointer, "TabDownloadAddresses")
 
     End Sub
 
@@ -243,7 +247,7 @@ Partial Public Class MemoryDownloadControl
 
         If AllowUserInteraction = False Then Exit Sub
 
-        ControlloCorrettezzaTestoTextBoxLostFocus(CType(sender, TextBox), Pointer, "TabDownloadAddresses")
+        CommonModule1.TextBoxLostFocusHandler(CType(sender, TextBox), Pointer, "TabDownloadAddresses")
 
     End Sub
 
@@ -253,13 +257,13 @@ Partial Public Class MemoryDownloadControl
 
         ' Size must parse as an integer greater than zero. Only then is the text passed on to be
         ' stored. Otherwise the box is only coloured.
-        If Not (IsInt(Val_WithSeparatori(Value_Size.Text))) Or (Val_WithSeparatori(Value_Size.Text) <= 0) Then
-            Value_Size.BackColor = ColoreControlloErrato
+        If Not (IsInt(ValTollerante_EsaDecSeparatori(Value_Size.Text))) Or (ValTollerante_EsaDecSeparatori(Value_Size.Text) <= 0) Then
+            Value_Size.BackColor = Color.Red
         Else
 
-            Value_Size.BackColor = ColoreControlloCorretto
+            Value_Size.BackColor = Color.White
             ' Unlike the other handlers, this uses the live binding position rather than Pointer.
-            ControlloCorrettezzaTestoTextBox(CType(sender, TextBox), MemoryDownloadNavigator.BindingSource.Position(), "TabDownloadAddresses")
+            CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), MemoryDownloadNavigator.BindingSource.Position(), "TabDownloadAddresses")
         End If
 
     End Sub
@@ -269,7 +273,7 @@ Partial Public Class MemoryDownloadControl
 
         If AllowUserInteraction = False Then Exit Sub
 
-        ComboNavigatorKeyDown(CType(sender, TextBox), e, Pointer, "TabDownloadAddresses")
+        CommonModule1.TextBoxKeyDownHandler(CType(sender, TextBox), e, Pointer, "TabDownloadAddresses")
 
     End Sub
 
@@ -278,7 +282,7 @@ Partial Public Class MemoryDownloadControl
 
         If AllowUserInteraction = False Then Exit Sub
 
-        ControlloCorrettezzaTestoTextBoxLostFocus(CType(sender, TextBox), Pointer, "TabDownloadAddresses")
+        CommonModule1.TextBoxLostFocusHandler(CType(sender, TextBox), Pointer, "TabDownloadAddresses")
 
     End Sub
 
@@ -287,12 +291,12 @@ Partial Public Class MemoryDownloadControl
         If AllowUserInteraction = False Then Exit Sub
 
         ' Same rule as Size: an integer greater than zero, or the value is not passed on.
-        If Not (IsInt(Val_WithSeparatori(Value_MaxDownloadBuffer.Text))) Or (Val_WithSeparatori(Value_MaxDownloadBuffer.Text) <= 0) Then
-            Value_MaxDownloadBuffer.BackColor = ColoreControlloErrato
+        If Not (IsInt(ValTollerante_EsaDecSeparatori(Value_MaxDownloadBuffer.Text))) Or (ValTollerante_EsaDecSeparatori(Value_MaxDownloadBuffer.Text) <= 0) Then
+            Value_MaxDownloadBuffer.BackColor = Color.Red
         Else
 
-            Value_MaxDownloadBuffer.BackColor = ColoreControlloCorretto
-            ControlloCorrettezzaTestoTextBox(CType(sender, TextBox), MemoryDownloadNavigator.BindingSource.Position(), "TabDownloadAddresses")
+            Value_MaxDownloadBuffer.BackColor = Color.White
+            CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), MemoryDownloadNavigator.BindingSource.Position(), "TabDownloadAddresses")
         End If
 
     End Sub
@@ -302,7 +306,7 @@ Partial Public Class MemoryDownloadControl
         If AllowUserInteraction = False Then Exit Sub
 
 
-        ComboNavigatorKeyDown(CType(sender, TextBox), e, Pointer, "TabDownloadAddresses")
+        CommonModule1.TextBoxKeyDownHandler(CType(sender, TextBox), e, Pointer, "TabDownloadAddresses")
 
 
     End Sub
@@ -312,7 +316,7 @@ Partial Public Class MemoryDownloadControl
 
         If AllowUserInteraction = False Then Exit Sub
 
-        ControlloCorrettezzaTestoTextBoxLostFocus(CType(sender, TextBox), Pointer, "TabDownloadAddresses")
+        CommonModule1.TextBoxLostFocusHandler(CType(sender, TextBox), Pointer, "TabDownloadAddresses")
 
     End Sub
 
@@ -322,7 +326,7 @@ Partial Public Class MemoryDownloadControl
 
         ' Description has no format rule, so any text counts as valid.
         Value_Description.BackColor = Color.White
-        ControlloCorrettezzaTestoTextBox(CType(sender, TextBox), Pointer, "TabDownloadAddresses")
+        CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), Pointer, "TabDownloadAddresses")
 
     End Sub
 
@@ -331,7 +335,7 @@ Partial Public Class MemoryDownloadControl
         If AllowUserInteraction = False Then Exit Sub
 
 
-        ComboNavigatorKeyDown(CType(sender, TextBox), e, Pointer, "TabDownloadAddresses")
+        CommonModule1.TextBoxKeyDownHandler(CType(sender, TextBox), e, Pointer, "TabDownloadAddresses")
 
 
     End Sub
@@ -341,7 +345,7 @@ Partial Public Class MemoryDownloadControl
 
         If AllowUserInteraction = False Then Exit Sub
 
-        ControlloCorrettezzaTestoTextBoxLostFocus(CType(sender, TextBox), Pointer, "TabDownloadAddresses")
+        CommonModule1.TextBoxLostFocusHandler(CType(sender, TextBox), Pointer, "TabDownloadAddresses")
 
     End Sub
 
@@ -352,7 +356,7 @@ Partial Public Class MemoryDownloadControl
 
         ' Type has no format rule either, so any text counts as valid.
         Value_Type.BackColor = Color.White
-        ControlloCorrettezzaTestoTextBox(CType(sender, TextBox), Pointer, "TabDownloadAddresses")
+        CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), Pointer, "TabDownloadAddresses")
 
     End Sub
 
@@ -367,7 +371,7 @@ Partial Public Class MemoryDownloadControl
         If Math.Abs(CInt(DeviceDataSet.Tables("TabDownloadAddresses").Rows(Pointer).Item("Comparison"))) <> BoolToInt01(Check_Comparison.Checked) Then
 
             DeviceDataSet.Tables("TabDownloadAddresses").Rows(Pointer).Item("Comparison") = BoolToInt01(Check_Comparison.Checked)
-            VerificaCheckBoxModifiche()
+            SetChangedflag(True)
         End If
     End Sub
 
@@ -387,7 +391,7 @@ Partial Public Class MemoryDownloadControl
             If CInt(DeviceDataSet.Tables("TabDownloadAddresses").Rows(Pointer).Item("ASCII")) <> Valore Then
 
                 DeviceDataSet.Tables("TabDownloadAddresses").Rows(Pointer).Item("ASCII") = Valore
-                VerificaCheckBoxModifiche()
+                SetChangedflag(True)
             End If
         End If
     End Sub
@@ -406,7 +410,7 @@ Partial Public Class MemoryDownloadControl
 
         SalvataggioFlagSoloCommit(True)
 
-        VerificaCheckBoxModifiche()
+        SetChangedflag(True)
         LeggiValoriRecordMemoryDownload()
 
 
@@ -429,12 +433,12 @@ Partial Public Class MemoryDownloadControl
             newRow.Delete()
 
             SalvataggioFlagSoloCommit(True)
-            VerificaCheckBoxModifiche()
+            SetChangedflag(True)
 
             VerificaVariabilita()
 
             SalvataggioFlagSoloCommit(True)
-            VerificaCheckBoxModifiche()
+            SetChangedflag(True)
 
             LeggiValoriRecordMemoryDownload()
 
