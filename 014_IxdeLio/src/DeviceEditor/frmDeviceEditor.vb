@@ -181,7 +181,7 @@ Partial Friend Class frmDeviceEditor
 
         If val = True Then
             Dim frm As FrmListaStringhePlain = New FrmListaStringhePlain
-            Carico_lingua_form(frmDeviceEditor_language_table, frmDeviceEditor_language_col, frm, "frmListaStringhePlain", True)
+            Traduzione_Form_e_Settaggio_Proprietà_Generali_Form(frm, "frmListaStringhePlain")
             frm.Text = GetLangItem("frmDeviceEditor", "LISTTITLE_MASTER_LANGUAGE", Nothing)
             frm.My_CancelVisibility = False
             frm.My_MultiSelectFlag = False
@@ -216,7 +216,7 @@ Partial Friend Class frmDeviceEditor
             Dim old_vis1 As Boolean = g_VISIBILITY_FORCED_MODE
             ' The global is forced only while the dialog is open and then restored.
             g_VISIBILITY_FORCED_MODE = True
-            frm.ShowDialog(MainForm)
+            frm.ShowDialog(Me)
             g_VISIBILITY_FORCED_MODE = old_vis1
             frm.Dispose()
 
@@ -282,17 +282,17 @@ Partial Friend Class frmDeviceEditor
 
         ' The setting is saved to TabCan and the dependent views are refreshed only when the value
         ' actually changes.
-        If val <> g_DEF_TRANSLATION_DISABLED Then
-            g_DEF_TRANSLATION_DISABLED = val
-            DeviceDataSet.Tables("TabCan").Rows(0).Item("CollapseTranslations") = g_DEF_TRANSLATION_DISABLED
+        If val <> SharedVars.extern_TraslationsAreCollapsed Then
+            SharedVars.extern_TraslationsAreCollapsed = val
+            DeviceDataSet.Tables("TabCan").Rows(0).Item("CollapseTranslations") = SharedVars.extern_TraslationsAreCollapsed
             VisualizzaMemoryMapByteModificata_pezzo_di_memoria()
 
-            GroupsForm.SistemaAspettoTabellaGruppi()
-            MemoryMap.LeggiValoriRecordMemoryMap()
+            GetGroupsControl().SistemaAspettoTabellaGruppi()
+            GetMemoryControl().LeggiValoriRecordMemoryMap()
         End If
 
         ' Keeps the editor checkbox in step with the global setting.
-        Me.TranslationDisabled.Checked = g_DEF_TRANSLATION_DISABLED
+        Me.TranslationDisabled.Checked = SharedVars.extern_TraslationsAreCollapsed
 
     End Sub
 

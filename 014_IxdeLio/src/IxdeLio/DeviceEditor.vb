@@ -38,7 +38,7 @@ Partial Friend Class frmDeviceEditor
 
 		' Settings are written with code page 1252. They must be saved before SettingsData is
 		' disposed below.
-		AppSettings.DataHelper.MyWriteXML_general(AppSettings.SettingsFolder, AppSettings.SettingsData, AppSettings.GetSettingsFileName(), XmlWriteMode.WriteSchema, False, 1252)
+		SharedVars.ECTDevicesXMLClassObj.MyWriteXML_general(AppSettings.SettingsFolder, AppSettings.SettingsData, AppSettings.GetSettingsFileName(), XmlWriteMode.WriteSchema, False, 1252)
 		SendDebugMessage(3, "WRITESETTINGS1" & Str(My.Computer.Clock.TickCount / 1000))
 		
 		AppSettings.SettingsData.Dispose()
@@ -56,7 +56,7 @@ Partial Friend Class frmDeviceEditor
 
 		' Changes raised while the editor is still initialising are ignored, so filling the lists
 		' writes nothing.
-		If Not EditorStatus.InitCompleted Then Exit Sub
+		If Not StartupModule.ApplicationReady Then Exit Sub
 		
 		treeActLine = "CAN"
 		If BitRateKer.SelectedIndex >= 0 Then
@@ -108,10 +108,10 @@ Partial Friend Class frmDeviceEditor
 					DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("BitRate_Kernel") = CStr(bitRate)
 					' BitRate_Kernel is set first because the calculation is handed the whole data
 					' set after that write.
-					DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("Applied_BitRate_Kernel") = CStr(AppSettings.DataHelper.Applied_BitRate_Kernel_Calculation(DeviceDataSet))
+					DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("Applied_BitRate_Kernel") = CStr(SharedVars.ECTDevicesXMLClassObj.Applied_BitRate_Kernel_Calculation(DeviceDataSet))
 					EditorControl.UpdateGenerationStartStop()
 					
-					DataViewWriter.SET_WriteDataView(DeviceData.DeviceDataView, writeResult)
+					SetChangedflag(True)
 				End If
 			End If
 
@@ -141,7 +141,7 @@ Partial Friend Class frmDeviceEditor
 
 		Dim writeResult As Boolean
 
-		If Not EditorStatus.InitCompleted Then Exit Sub
+		If Not StartupModule.ApplicationReady Then Exit Sub
 		
 		treeActLine = "CAN"
 		If BitRateApp.SelectedIndex >= 0 Then
@@ -187,9 +187,9 @@ Partial Friend Class frmDeviceEditor
 					DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("BitRate") = CStr(bitRate)
 					' BitRate is stored before Applied_BitRate is calculated, for the same reason
 					' as in UpdateKernelBitRate.
-					DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("Applied_BitRate") = CStr(AppSettings.DataHelper.Applied_BitRate_Application_Calculation(DeviceDataSet))
+					DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("Applied_BitRate") = CStr(SharedVars.ECTDevicesXMLClassObj.Applied_BitRate_Application_Calculation(DeviceDataSet))
 					
-					DataViewWriter.SET_WriteDataView(DeviceData.DeviceDataView, writeResult)
+					SetChangedflag(True)
 					
 					EditorControl.UpdateGenerationStartStop()
 					

@@ -10,6 +10,7 @@ Module EditorPages
     Private IncrementsPanel As IncrementsControl
     Private ValuesPanel As Values_Control
     Private ArrayPanels(3) As ArrayContainerControl
+    Private MemoryPanel As Memory_Control
 
     Private Function Placed(Of T As {Control, New})(ByRef panel As T, ByVal page As Panel) As T
         If panel Is Nothing Then
@@ -33,6 +34,11 @@ Module EditorPages
 
     Public Function GetCalibrationValuesControl() As Values_Control
         Return Placed(ValuesPanel, frmDeviceEditor.Values_Sfondo)
+    End Function
+
+    ''' <summary>The memory map's panel, in the window's memory-map page.</summary>
+    Public Function GetMemoryControl() As Memory_Control
+        Return Placed(MemoryPanel, frmDeviceEditor.TabPageMemoryMap)
     End Function
 
     ''' <summary>The array panel of kind tipo (0 shared axes, 1 curves, 2 maps, 3 cuboids), its kind set when it is placed.</summary>
