@@ -146,13 +146,13 @@ Partial Friend Class frmDeviceEditor
                 ' block runs only when the name or date really changed.
                 If DescAttuale <> ELFNameAttuale Or DataAttuale <> DataCurrElf Then
                     '3) aggiornamento forzato descrizione su UnitInfoDataset
-                    Call SharedVars.ECTDevicesXMLClassObj.SetDtbDescription(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice, UnitList(DeviceNameSorgente_UnitIndex).SourceIDValue)
+                    Call SharedVars.ECTDevicesXMLClassObj.SetDtbDescription(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice, DeviceSettingsList(DeviceKey).SourceIDValue)
                     Call SharedVars.ECTDevicesXMLClassObj.SetDtbElfEstName(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice, ELFNameAttuale)
                     '4) aggiornamento descrizione su label apposita
-                    DescrizioneDiTabCan.Text = UnitList(DeviceNameSorgente_UnitIndex).SourceIDValue
+                    DescrizioneDiTabCan.Text = DeviceSettingsList(DeviceKey).SourceIDValue
                     '5) invia in HW tale Desc x recupero in FW
-                    Call SendSourceIDStringToDevice(UnitList(DeviceNameSorgente_UnitIndex).SourceIDValue)
-                    Call SharedVars.ECTDevicesXMLClassObj.SetDtbDescription(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice, UnitList(DeviceNameSorgente_UnitIndex).SourceIDValue)
+                    Call SendSourceIDStringToDevice(DeviceSettingsList(DeviceKey).SourceIDValue)
+                    Call SharedVars.ECTDevicesXMLClassObj.SetDtbDescription(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice, DeviceSettingsList(DeviceKey).SourceIDValue)
                     Dim DeviceIsEncrypted As Boolean = False
                     Dim DeviceIsEncryptedRsa As Boolean
                     SharedVars.ECTDevicesXMLClassObj.GetDeviceIsEncrypted(extern_shared_IndiceDevice, DeviceIsEncrypted, DeviceIsEncryptedRsa)
@@ -224,25 +224,25 @@ Partial Friend Class frmDeviceEditor
          ) Handles BitRateKer.TextChanged
         ' TextChanged and SelectedIndexChanged run the same update, so both typing and picking
         ' from the list take effect.
-        Call AggiornaBitRateKer()
+        Call UpdateKernelBitRate()
         Call RefreshPartialForm()
     End Sub
     Private Sub BitRateKer_SelectedIndexChanged( _
         ByVal [e] As System.Object, ByVal [m] As System.EventArgs _
          ) Handles BitRateKer.SelectedIndexChanged
-        Call AggiornaBitRateKer()
+        Call UpdateKernelBitRate()
         Call RefreshPartialForm()
     End Sub
     Private Sub BitRateApp_TextChanged( _
         ByVal [e] As System.Object, ByVal [m] As System.EventArgs _
          ) Handles BitRateApp.TextChanged
-        Call AggiornaBitRateApp()
+        Call UpdateApplicationBitRate()
         Call RefreshPartialForm()
     End Sub
     Private Sub BitRateApp_SelectedIndexChanged( _
         ByVal [e] As System.Object, ByVal [m] As System.EventArgs _
          ) Handles BitRateApp.SelectedIndexChanged
-        Call AggiornaBitRateApp()
+        Call UpdateApplicationBitRate()
         Call RefreshPartialForm()
     End Sub
 

@@ -74,18 +74,18 @@ Partial Friend Class frmDeviceEditor
 
         Else
             'Rimozione del Tab
-            DescrizioneDiTabCan.Text = TabCanTypeList(CurrentSpecificSourceTabCanIndex).SourceIDValue
-            TitoloModificaDes(TabCanTypeList(CurrentSpecificSourceTabCanIndex).SourceIDValue)
+            DescrizioneDiTabCan.Text = DeviceSettingsList(DeviceKey).SourceIDValue
+            TitoloModificaDes(DeviceSettingsList(DeviceKey).SourceIDValue)
 
             ' The description is written and the configuration flagged as changed only when the
             ' value actually differs, so a plain refresh leaves Tabmodificato alone. Messaggio
             ' collects the name of each changed item.
-            If CStr(DeviceDataSet.Tables("TabCan").Rows(0).Item("Descrizione")) <> TabCanTypeList(CurrentSpecificSourceTabCanIndex).SourceIDValue Then
-                DeviceDataSet.Tables("TabCan").Rows(0).Item("Descrizione") = TabCanTypeList(CurrentSpecificSourceTabCanIndex).SourceIDValue
+            If CStr(DeviceDataSet.Tables("TabCan").Rows(0).Item("Descrizione")) <> DeviceSettingsList(DeviceKey).SourceIDValue Then
+                DeviceDataSet.Tables("TabCan").Rows(0).Item("Descrizione") = DeviceSettingsList(DeviceKey).SourceIDValue
 
-                MetteQuiLeProceduredaFareTabModificato(True)
-                Tabmodificato = True
-                Messaggio &= vbCrLf & "TabCan Descrizione"
+                AziendaDeviceModified(True)
+                FixedInternalNameModified = True
+                DataModification &= vbCrLf & "TabCan Descrizione"
             End If
 
 
@@ -259,7 +259,7 @@ Partial Friend Class frmDeviceEditor
         ' disabled leave ELFData and the modified flag untouched.
         If EventiAbilitati Then
             DeviceDataSet.Tables("ELFData").Rows(0).Item("AutomaticValidation") = AutomaticValidationIsRequiredByUser.Checked
-            MetteQuiLeProceduredaFareTabModificato(True)
+            AziendaDeviceModified(True)
 
             ' After a Change of status of the ELFData, a validation is done (just doing it, since it is done only if a ChannelsNavigator.Enabled / VirtualChannelsNavigator.Enabled)
             ValidazioneAutomatica()
@@ -324,9 +324,9 @@ Partial Friend Class frmDeviceEditor
         ' The Data from the GUI (graphical user interface) is redrawn 
         ' ... in order to update the .Elf 'Date' if it has changed
         ' This is done bring the tabs to an Unloaded state ...
-        CurrentContextSensitiveELF.MyElfoLetto = False
+        ElfClassObject.MyElfoLetto = False
         ' ... and the 'Data' is actually recreated/redrawn at a next Navigation to the tab 
-        CurrentContextSensitiveELF.ElfIsLoaded = False
+        ElfClassObject.ElfIsLoaded = False
 
         ValidazioneDellaElf_Just_Load_it()
 
@@ -343,13 +343,13 @@ Partial Friend Class frmDeviceEditor
         Dim _ElfDate As DateTime
         Dim _ElfFileName As String = GetSourceId_for_ProjectName_for_Versione(_ElfDate)
 
-        If Not CurrentContextSensitiveELF Is Nothing Then
-            CurrentContextSensitiveELF.Dispose()
-            CurrentContextSensitiveELF = Nothing
+        If Not ElfClassObject Is Nothing Then
+            ElfClassObject.Dispose()
+            ElfClassObject = Nothing
         End If
         ' The previous ElfClass is disposed first, so only one instance is held in
-        ' CurrentContextSensitiveELF.
-        CurrentContextSensitiveELF = New IxdeLio.ElfClass
+        ' ElfClassObject.
+        ElfClassObject = New IxdeLio.ElfClass
         OpenElf_DialogConfirmation(_ElfFileName, False, False, "", True, True)
 
     End Sub
@@ -401,7 +401,7 @@ Partial Friend Class frmDeviceEditor
         ' is discarded from the box.
         KernelIdBox.BackColor = Color.White
         KernelIdBox.ForeColor = Color.Black
-        KernelIdBox.Text = TabCanTypeList(CurrentSpecificSourceTabCanIndex).KernelID
+        KernelIdBox.Text = DeviceSettingsList(DeviceKey).KernelID
         EnablePrgKernelSave()
     End Sub
 End Class

@@ -26,7 +26,7 @@ Partial Friend Class frmDeviceEditor
     Private Sub SpeTabManToolStripMenuItem_Click(ByVal e As Object, ByVal m As System.EventArgs) Handles SpeTabManToolStripMenuItem.Click
 
         ' The dialog is modal, so the reload below runs only after it closes.
-        IMoQ3vOM1mGIgtN9Q1Tm.A64OMpV4Dqu.FrmSpecialFunctions.ShowDialog(Sl80lZXPeXq)
+        FrmSpecialFunctions.ShowDialog(Me)
 
         MakeSaveButtonsAvailable(False)
 
@@ -71,7 +71,7 @@ Partial Friend Class frmDeviceEditor
 
     Private Sub KernelCombo_SelectedIndexChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles KernelCombo.SelectedIndexChanged
         Dim NewTableShow As DataTable
-        If i1QITa0qpm6hgLV7AUhX.K7H0qHNFxbJ Then
+        If StartupModule.ApplicationReady Then
             ' NewKernel reflects the device's current kernel type. Only a change that differs from
             ' it does anything.
             If ((KernelCombo.SelectedIndex = 0) And (DeviceSettingsList(DeviceKey).NewKernel)) Then
@@ -80,7 +80,7 @@ Partial Friend Class frmDeviceEditor
                         DeviceDataSet.Tables.Remove("PrgProgrammerHeader")
                         Dim MyEnabler As Boolean
                         CaricaDeviceSettings(MyEnabler)
-                        lsZOjKFWOh6()
+                        RefreshKernelForm()
                         SetChangedflag(True)
                         MakeSaveButtonsAvailable(False)
                     Else
@@ -152,7 +152,7 @@ Partial Friend Class frmDeviceEditor
                         DeviceDataSet.Tables.Add(NewTableShow)
                         Dim MyEnabler As Boolean
                         CaricaDeviceSettings(MyEnabler)
-                        lsZOjKFWOh6()
+                        RefreshKernelForm()
                         SetChangedflag(True)
                         MakeSaveButtonsAvailable(False)
                     Else
@@ -168,7 +168,7 @@ Partial Friend Class frmDeviceEditor
 
     Private Sub LineApp_SelectedIndexChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles LineApp.SelectedIndexChanged
         KblOwPXr4Zo()
-        iZKOwYXvpG9()
+        AggiornaColoreDebugUtilityLine()
         ' The ID_EFI layout is shown only when the application line is index 0, which is CAN.
         TableLayout_ID_EFI.Visible = (LineApp.SelectedIndex = 0)
     End Sub
@@ -178,25 +178,25 @@ Partial Friend Class frmDeviceEditor
     ''' </summary>
     Private Sub LineApp_TextChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles LineApp.TextChanged
         KblOwPXr4Zo()
-        iZKOwYXvpG9()
+        AggiornaColoreDebugUtilityLine()
         TableLayout_ID_EFI.Visible = (LineApp.SelectedIndex = 0)
     End Sub
 
     Private Sub LineKer_SelectedIndexChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles LineKer.SelectedIndexChanged
         RyHOwXPXFoq()
-        iZKOwYXvpG9()
+        AggiornaColoreDebugUtilityLine()
     End Sub
 
     Private Sub LineKer_TextChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles LineKer.TextChanged
         RyHOwXPXFoq()
-        iZKOwYXvpG9()
+        AggiornaColoreDebugUtilityLine()
     End Sub
 
     ''' <summary>
     ''' This does nothing when the flag is false or no line is selected.
     ''' </summary>
     Public Sub KblOwPXr4Zo()
-        If Not i1QITa0qpm6hgLV7AUhX.K7H0qHNFxbJ Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
         If LineApp.SelectedIndex < 0 Then Exit Sub
         Dim PysLine As String
         Select Case LineApp.SelectedIndex
@@ -260,15 +260,15 @@ Partial Friend Class frmDeviceEditor
                 DeviceDataSet.Tables("CommunicationLineSettings").Rows(0)("Line") = PysLine
                 ' The applied bit rate is computed from the whole dataset after Line has been
                 ' updated, so it uses the new line.
-                DeviceDataSet.Tables("CommunicationLineSettings").Rows(0)("Applied_BitRate") = yFI0UINsd8n.Applied_BitRate_Application_Calculation(DeviceDataSet)
+                DeviceDataSet.Tables("CommunicationLineSettings").Rows(0)("Applied_BitRate") = SharedVars.ECTDevicesXMLClassObj.Applied_BitRate_Application_Calculation(DeviceDataSet)
                 Dim MyEn As Boolean
                 CaricaDeviceSettings(MyEn)
                 MakeSaveButtonsAvailable(False)
             End If
         End If
-        o1TOja3IuqB(True)
-        vRGOwOLgjf2(True)
-        UH6OjCI2Gv7()
+        ValidateCanIDApp(True)
+        TextChanged_App(True)
+        Formattazione()
         InvOwB6Nh3c()
 
     End Sub
@@ -277,7 +277,7 @@ Partial Friend Class frmDeviceEditor
     ''' Line_Kernel.
     ''' </summary>
     Public Sub RyHOwXPXFoq()
-        If Not i1QITa0qpm6hgLV7AUhX.K7H0qHNFxbJ Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
         If LineKer.SelectedIndex < 0 Then Exit Sub
         Dim PysLine As String
         Select Case LineKer.SelectedIndex
@@ -333,22 +333,22 @@ Partial Friend Class frmDeviceEditor
                 DeviceDataSet.Tables("CommunicationLineSettings").Rows(0)("Line_Kernel") = PysLine
                 ' The kernel bit rate is recomputed after Line_Kernel is written, so it uses the
                 ' new line.
-                DeviceDataSet.Tables("CommunicationLineSettings").Rows(0)("Applied_BitRate_Kernel") = yFI0UINsd8n.Applied_BitRate_Kernel_Calculation(DeviceDataSet)
+                DeviceDataSet.Tables("CommunicationLineSettings").Rows(0)("Applied_BitRate_Kernel") = SharedVars.ECTDevicesXMLClassObj.Applied_BitRate_Kernel_Calculation(DeviceDataSet)
                 Dim MyEn As Boolean
                 CaricaDeviceSettings(MyEn)
                 MakeSaveButtonsAvailable(False)
             End If
         End If
         k4BOwRbchvv(True)
-        CZcOw1tF7Mt(True)
-        UH6OjCI2Gv7()
+        ControlloEstremi_Kernel(True)
+        Formattazione()
         btrOwbAmfCo()
         InvOwB6Nh3c()
 
     End Sub
     Public Sub cGAOwyf7nVF()
 
-        If Not i1QITa0qpm6hgLV7AUhX.K7H0qHNFxbJ Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
         Dim ExtendedID As Boolean = False
         Dim Base_u16 As Integer
         Dim IdArraytemp_u16() As String
@@ -381,7 +381,7 @@ Partial Friend Class frmDeviceEditor
                 ' error is logged and the dialog reopens.
                 Do
                     Dim newFrmBits As New FrmBits(Base_u16, IdBase_App_u16)
-                    newFrmBits.ShowDialog(Sl80lZXPeXq)
+                    newFrmBits.ShowDialog(Me)
                     ' On Cancel the format goes back to standard and the method exits before the
                     ' flag or any ID is written.
                     If newFrmBits.DialogResult = Windows.Forms.DialogResult.Cancel Then
@@ -431,12 +431,12 @@ Partial Friend Class frmDeviceEditor
             ' Str adds a leading space to non-negative numbers, which Trim removes. The box shows
             ' the ID in decimal, then in hex.
             CanAdrBox.Text = Trim(Str(DeviceSettingsList(DeviceKey).AskBaseCANId_Application_IDEFI)) + " (0x" + Hex(DeviceSettingsList(DeviceKey).AskBaseCANId_Application_IDEFI) + ")"
-            o1TOja3IuqB(True)
-            vRGOwOLgjf2(True)
-            UH6OjCI2Gv7()
-            o1TOja3IuqB(True)
-            vRGOwOLgjf2(True)
-            UH6OjCI2Gv7()
+            ValidateCanIDApp(True)
+            TextChanged_App(True)
+            Formattazione()
+            ValidateCanIDApp(True)
+            TextChanged_App(True)
+            Formattazione()
             SetChangedflag(True)
             FixedInternalNameModified = True
             DataModification += vbNewLine + "CAN_Id"

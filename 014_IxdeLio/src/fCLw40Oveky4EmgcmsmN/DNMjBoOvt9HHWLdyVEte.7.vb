@@ -14,7 +14,7 @@ Partial Friend Class frmDeviceEditor
     ''' fdK0GbvMitZ. It then refreshes the address box and re-runs the checks.
     ''' </summary>
     Public Sub CjpOw7kfb09()
-        If TZ6R1l0qAmihYoLpwww2.i1QITa0qpm6hgLV7AUhX.K7H0qHNFxbJ = False Then
+        If StartupModule.ApplicationReady = False Then
             Exit Sub
         End If
 
@@ -70,11 +70,11 @@ Partial Friend Class frmDeviceEditor
             CanAdrBox.Text = Trim(Str(DeviceSettingsList(DeviceKey).AskBaseCANId_Kernel_IDEFI)) & " (0x" & Hex(DeviceSettingsList(DeviceKey).AskBaseCANId_Kernel_IDEFI) & ")"
 
             k4BOwRbchvv(True)
-            CZcOw1tF7Mt(True)
-            UH6OjCI2Gv7()
+            ControlloEstremi_Kernel(True)
+            Formattazione()
             k4BOwRbchvv(True)
-            CZcOw1tF7Mt(True)
-            UH6OjCI2Gv7()
+            ControlloEstremi_Kernel(True)
+            Formattazione()
             InvOwB6Nh3c()
             SetChangedflag(True)
             FixedInternalNameModified = True
@@ -175,7 +175,7 @@ Partial Friend Class frmDeviceEditor
 
         End If
 
-        EEhOjGUXR2M()
+        AggiornaColoreDebugUtilityBitRate()
 
 
         If LineKer.SelectedIndex = 0 Then
@@ -238,7 +238,7 @@ Partial Friend Class frmDeviceEditor
             End If
         End If
 
-        kaHOjn2C1b0()
+        AggiornaColoreDebugUtilityBitRate()
 
     End Sub
     ''' <summary>
@@ -378,7 +378,7 @@ Partial Friend Class frmDeviceEditor
                 End If
         End Select
 
-        If e Then UH6OjCI2Gv7()
+        If e Then Formattazione()
 
     End Sub
 

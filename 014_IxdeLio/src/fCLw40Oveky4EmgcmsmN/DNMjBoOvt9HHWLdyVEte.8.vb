@@ -245,7 +245,7 @@ Namespace fCLw40Oveky4EmgcmsmN
                 ' changed.
                 If DeviceDataSet.Tables("ELFData").Columns.Contains("ExcludedPrefixes") = False Then
                     DeviceDataSet.Tables("ELFData").Columns.Add(AggiungiCampo("ExcludedPrefixes", 10, Nothing))
-                    SetHasDBChangedForEnabledApply(True)
+                    SetChangedflag(True)
                     ABLTables()
                 End If
                 ' The row is written only when the value differs, so unchanged text does not
@@ -270,7 +270,7 @@ Namespace fCLw40Oveky4EmgcmsmN
             If DBEditEnabled Then
                 If DeviceDataSet.Tables("ELFData").Columns.Contains("IncludedAddressRanges") = False Then
                     DeviceDataSet.Tables("ELFData").Columns.Add(AggiungiCampo("IncludedAddressRanges", 10, Nothing))
-                    SetHasDBChangedForEnabledApply(True)
+                    SetChangedflag(True)
                     ABLTables()
                 End If
                 If Not CStr(DeviceDataSet.Tables("ELFData").Rows(0).Item("IncludedAddressRanges")) = IncludedAddressRanges.Text Then
@@ -296,7 +296,7 @@ Namespace fCLw40Oveky4EmgcmsmN
             If DBEditEnabled Then
                 If DeviceDataSet.Tables("ELFData").Columns.Contains("UseIncludedAddressRanges") = False Then
                     DeviceDataSet.Tables("ELFData").Columns.Add(AggiungiCampo("UseIncludedAddressRanges", 1, Nothing))
-                    SetHasDBChangedForEnabledApply(True)
+                    SetChangedflag(True)
                     ABLTables()
                 End If
                 If Not CBool(DeviceDataSet.Tables("ELFData").Rows(0).Item("UseIncludedAddressRanges")) = useIncludedAddresses.Checked Then
@@ -329,7 +329,7 @@ Namespace fCLw40Oveky4EmgcmsmN
                     Dim y As Integer = IDGrid.SelectedRows(0).Index
 
                     DeviceDataSet.Tables("CAN_Id_List").Rows.RemoveAt(y)
-                    SetHasDBChangedForEnabledApply(True)
+                    SetChangedflag(True)
                     ' The grid is rebuilt from the table so that its indexes match the table rows
                     ' again after the removal.
                     Me.IDGrid.Rows.Clear()
