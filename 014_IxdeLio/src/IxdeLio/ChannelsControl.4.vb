@@ -26,19 +26,19 @@ Partial Public Class ChannelsControl
         Dim ds As DataSet
         Dim letturaEseguita As Boolean
         Dim haErrore As Boolean
-        Dim path As String = MyApp.SharedData.Carica_Settaggi(MyApp.RemoteDevice, MyApp.AlterDevice, MyApp.ProgramName, "LoadExtraVariablesDevice", "Directory", False)
+        Dim path As String = SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "LoadExtraVariablesDevice", "Directory", False)
         If path = "" Then path = CalneZa.EvneZa.GET_Directory_Data_ECT("") & "\DEVICE\"
         ' The dialog repeats until a file is accepted. Cancelling it returns, and a read reporting
         ' an error also returns.
         While (True)
-            If Not CalneZa.DialogModule.ApriFile(MyApp.MainForm, fileScelti, Utility.GetMultiLanguageText("OPEN_DEV_TITLE", "STANDARD_OPEN"), "", Replace(".XML", ".", ""), path, "", False) Then Return
+            If Not CalneZa.DialogModule.ApriFile(frmDeviceEditor, fileScelti, Utility.GetMultiLanguageText("OPEN_DEV_TITLE", "STANDARD_OPEN"), "", Replace(".XML", ".", ""), path, "", False) Then Return
             ' An empty choice or the current device's own file is rejected, and the dialog opens
             ' again.
-            If UCase(fileScelti(0)) = "" OrElse UCase(fileScelti(0)) = UCase(MyApp.SharedData.GetDevice_PathAndCompleteName(DeviceModule.CurrentDevice)) Then
+            If UCase(fileScelti(0)) = "" OrElse UCase(fileScelti(0)) = UCase(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice)) Then
             Else
 
                 ds = New DataSet
-                If MyApp.SharedData.MyReadXML_general(MyApp.RemoteDevice, MyApp.AlterDevice, ds, fileScelti(0), letturaEseguita, haErrore) Then
+                If SharedVars.ECTDevicesXMLClassObj.MyReadXML_general(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, ds, fileScelti(0), letturaEseguita, haErrore) Then
                     If haErrore Then
                         ds.Dispose()
                         Return
@@ -51,7 +51,7 @@ Partial Public Class ChannelsControl
                             If ds.Tables(tableName).Columns.Contains("FactoryName") And ds.Tables(tableName).Columns.Contains("TabAdr") Then
 
                                 'Modify 17.08.2020
-                                MyApp.SharedData.Salva_Settaggi(MyApp.RemoteDevice, MyApp.AlterDevice, MyApp.ProgramName, "LoadExtraVariablesDevice", "Directory", CalneZa.FileModule.GetPath(fileScelti(0)), False, False)
+                                SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "LoadExtraVariablesDevice", "Directory", CalneZa.FileModule.GetPath(fileScelti(0)), False, False)
                                 ' The accepted DataSet stays open because the import reads it
                                 ' below. Only rejected ones are disposed.
                                 Exit While
@@ -111,7 +111,7 @@ Partial Public Class ChannelsControl
                         ' MODIFY 27.1.2020
                         Dim done As Boolean = False
 
-                        done = MyApp.myElfClass.LoadElfForValidation(ChannelsModule.PermettiELFConAddressCheck, ELFHrex, ChannelsModule.ValidationEmpty(), ChannelsModule.CaricaTutteILabelELFSalvandoliInValidation(), ChannelsModule.DimensioniCaricamentoELFInElfValidation(False), ElfData.GetElfCache(DeviceModule.DeviceDataSet), sNewLabelNamePointer, bNewLabelSize, elfErrorText, elfErrorCode)
+                        done = DeviceModule.ElfClassObject.LoadElfForValidation(ChannelsModule.PermettiELFConAddressCheck, ELFHrex, ChannelsModule.ValidationEmpty(), ChannelsModule.CaricaTutteILabelELFSalvandoliInValidation(), ChannelsModule.DimensioniCaricamentoELFInElfValidation(False), ElfData.GetElfCache(DeviceModule.DeviceDataSet), sNewLabelNamePointer, bNewLabelSize, elfErrorText, elfErrorCode)
 
 
                         ' If the ELF cannot be loaded, the error is shown and the import goes on
@@ -160,7 +160,7 @@ Partial Public Class ChannelsControl
         Dim LastTab As Integer = DeviceModule.DeviceDataSet.Tables(tableName).Rows.Count - 1
         ' The add button stays disabled for the whole import. The early returns above all happen
         ' before this point.
-        MyApp.ChannelAddButton.Enabled = False
+        ChannelsNavigator_AddNewItem.Enabled = False
 
         Dim visible As Boolean = True
         Dim indexgroup As Integer = 2
@@ -200,7 +200,7 @@ Partial Public Class ChannelsControl
                     Dim nodeDest As New ElfClass.ELFChildType
                     nodeDest.NewName = ""
 
-                    MyApp.myElfClass.Naviga2(CStr(rowOriginale.Item("FactoryName")), visible, indexgroup, indexInELFchild, NameChildUsedinELFOutdata, nodeDest)
+                    DeviceModule.ElfClassObject.Naviga2(CStr(rowOriginale.Item("FactoryName")), visible, indexgroup, indexInELFchild, NameChildUsedinELFOutdata, nodeDest)
                     If indexInELFchild = -1 Then esiste = False
                 End If
             End If
@@ -451,7 +451,7 @@ Partial Public Class ChannelsControl
         A(0) = Trim(Str(intra))
         A(1) = ""
         Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 59, A)
-        MyApp.ChannelAddButton.Enabled = True
+        ChannelsNavigator_AddNewItem.Enabled = True
     End Sub
 
 #End Region

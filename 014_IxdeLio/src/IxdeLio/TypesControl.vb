@@ -361,12 +361,12 @@ Public Class TypesControl
 
         ' The ELF is loaded here on demand, and the variable names are refreshed only when that
         ' load succeeds.
-        If Elf.ElfIsLoaded = False Then
+        If DeviceModule.ElfClassObject.ElfIsLoaded = False Then
             Dim Caricamento_OK As Boolean
             '''''''''' carica automaticamente elf
             Dim Messaggio As String = ""
 
-            Caricamento_OK = Elf.LoadElfForValidation(FlagRamFactory, Mode_String,
+            Caricamento_OK = DeviceModule.ElfClassObject.LoadElfForValidation(FlagRamFactory, Mode_String,
                        Get_signature_list_from_ObjXmlDoc(),
                        flagbranchcode(),
                        LoadElfForced(False), AssemblyVersion(DeviceDataSet),
@@ -391,13 +391,13 @@ Public Class TypesControl
         mFrm.My_List.Columns.Add(AggiungiCampo("Name", 10, Nothing))
         mFrm.My_List.Columns.Add(AggiungiCampo("Address", 10, Nothing))
         ' tabella unica
-        For index As Integer = 0 To Elf.ListaVariabiliElfOriginaleCompatta.Length - 1
+        For index As Integer = 0 To DeviceModule.ElfClassObject.ListaVariabiliElfOriginaleCompatta.Length - 1
             Dim datarow2 As DataRow = mFrm.My_List.NewRow
             ' Index keeps the position in ListaVariabiliElfOriginaleCompatta, so the selection can
             ' be mapped back after the list is sorted or searched.
             datarow2("Index") = index
-            datarow2("Name") = Elf.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.Name
-            datarow2("Address") = "0x" & FixedSizeAddressHex(CULng(Elf.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.Address), 4)
+            datarow2("Name") = DeviceModule.ElfClassObject.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.Name
+            datarow2("Address") = "0x" & FixedSizeAddressHex(CULng(DeviceModule.ElfClassObject.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.Address), 4)
             mFrm.My_List.Rows.Add(datarow2)
         Next
 
@@ -433,7 +433,7 @@ Public Class TypesControl
             Dim AggiornaIstanze As Boolean = True
             Dim Mode As Integer = 4
 
-            Elf.Naviga2(Elf.ListaVariabiliElfOriginaleCompatta(Indice_invariante).oggettobase.DaDll.Name, AggiornaIstanze, Mode, indirizzo, start, Elemento)
+            DeviceModule.ElfClassObject.Naviga2(DeviceModule.ElfClassObject.ListaVariabiliElfOriginaleCompatta(Indice_invariante).oggettobase.DaDll.Name, AggiornaIstanze, Mode, indirizzo, start, Elemento)
             If Elemento.NewName <> "" Then
                 ' Conversazione necessaria per gestire nomi vecchi (non interni)
 
@@ -901,12 +901,12 @@ Public Class TypesControl
         nonReferenziate = New List(Of String)
         referenziate = New List(Of String)
         CaricaVariabiliReferenziate(referenziate, True)
-        For index As Integer = 0 To UBound(Elf.ListaVariabiliElfOriginaleCompatta)
+        For index As Integer = 0 To UBound(DeviceModule.ElfClassObject.ListaVariabiliElfOriginaleCompatta)
             ' Variables flagged static are never checked or listed.
-            If Not Int01ToBool(CInt(Elf.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.flagStatic)) Then
-                Dim inizioVariabile As UInteger = Elf.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.Address
+            If Not Int01ToBool(CInt(DeviceModule.ElfClassObject.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.flagStatic)) Then
+                Dim inizioVariabile As UInteger = DeviceModule.ElfClassObject.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.Address
                 Dim fineVariabile As UInteger = 0
-                Dim ultimoByte As Long = CLng(inizioVariabile + Elf.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.byteSize) - 1
+                Dim ultimoByte As Long = CLng(inizioVariabile + DeviceModule.ElfClassObject.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.byteSize) - 1
                 ' A zero byteSize gives a last byte one below the start, so the end is pinned to
                 ' the start and the variable is treated as one byte wide.
                 If ultimoByte < inizioVariabile Then
@@ -918,7 +918,7 @@ Public Class TypesControl
                 ' its last byte lies inside the range. A variable that starts before the range and
                 ' ends after it is not listed.
                 If inizioVariabile >= val1 And inizioVariabile <= val2 Or fineVariabile >= val1 And fineVariabile <= val2 Then
-                    Dim nome As String = NomeBaseVariabile(Elf.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.Name)
+                    Dim nome As String = NomeBaseVariabile(DeviceModule.ElfClassObject.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.Name)
                     If Not referenziate.Contains(nome) Then nonReferenziate.Add(nome)
                 End If
             End If
