@@ -56,18 +56,9 @@ Partial Module CommonModule
 
     ''' <summary>Each channel, virtual channel and calibration object part that uses formula idFormula.</summary>
     Public Sub trova_riferimento_formula(ByVal idFormula As String, ByVal descrittore As String, ByVal lista As List(Of RelatedObjectsType))
-        For Each tabella As DataTable In DeviceDataSet.Tables
-            If tabella.TableName = "CalibrationFormulas" Then Continue For
-            For parte As Integer = 0 To 3
-                Dim colonna As String = If(parte = 0, "Var_FormulaID", "BreakPoint" & parte & "_FormulaID")
-                If tabella.TableName = "Channels" OrElse tabella.TableName = "VirtualChannels" Then colonna = If(parte = 0, tabella.TableName.TrimEnd("s"c) & "_FormulaID", "")
-                If colonna = "" OrElse Not tabella.Columns.Contains(colonna) Then Continue For
-                For Each riga As DataRow In tabella.Rows
-                    If riga.RowState = DataRowState.Deleted OrElse StringaNonNull(riga, colonna) <> idFormula Then Continue For
-                    lista.Add(New RelatedObjectsType With {.FACTORY_NAME = StringaNonNull(riga, "FactoryName"), .TABLE_NAME = tabella.TableName, .DESCRIPTOR = StringaNonNull(riga, "CalibrationTypeID"),
-                        .TAB_ADRESS = CInt(Val(StringaNonNull(riga, "TabAdr"))), .OffsetByte = CInt(Val(StringaNonNull(riga, "OffsetByte"))), .DimensionIndex = parte})
-                Next
-            Next
+        For Each uso As KeyValuePair(Of DataRow, Integer) In OggettiCollegati(DeviceDataSet, "FormulaID", idFormula)
+            lista.Add(New RelatedObjectsType With {.FACTORY_NAME = StringaNonNull(uso.Key, "FactoryName"), .TABLE_NAME = uso.Key.Table.TableName, .DESCRIPTOR = StringaNonNull(uso.Key, "CalibrationTypeID"),
+                .TAB_ADRESS = CInt(Val(StringaNonNull(uso.Key, "TabAdr"))), .OffsetByte = CInt(Val(StringaNonNull(uso.Key, "OffsetByte"))), .DimensionIndex = uso.Value})
         Next
     End Sub
 

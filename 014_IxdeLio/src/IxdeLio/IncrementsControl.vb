@@ -7,16 +7,16 @@ Public Class IncrementsControl
 
     Public Sub New()
         InitializeComponent()
-        AddHandler RICERCATO_Increment.Control.PreviewKeyDown, AddressOf RicercaPreviewKeyDown
-        RICERCATO_Increment.ToolTipText = TooltipRicerca
-        ImpostaStileControlli(Me)
+        AddHandler RICERCATO_Increment.Control.PreviewKeyDown, AddressOf Ricerca_PreviewKeyDown
+        RICERCATO_Increment.ToolTipText = RicercaToolTipText
+        ImpostaControllo(Me)
         Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, "frmDeviceEditor", True)
         IncrementsNavigator.Visible = True
         ' Set after Carico_lingua_form, so these texts are the ones that remain on the buttons.
         Increments_Navigator_Aggiungi.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_ADD", Nothing)
         Increments_Navigator_Elimina.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE", Nothing)
         Increments_Navigator_EliminaInutilizzati.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE_UNUSED", Nothing)
-        ImpostaNavigatore(IncrementsNavigator)
+        ImpostaNavigator(IncrementsNavigator)
     End Sub
 
     Private Sub Increments_Navigator_Aggiungi_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Increments_Navigator_Aggiungi.Click
@@ -55,7 +55,7 @@ Public Class IncrementsControl
 
             If IDIncrement = "" Then Exit Sub
 
-            If ControlloEsistenza_ID_Tabella("Increments", "ID='" + IDIncrement + "'", IDIncrement, "") Then
+            If uTrovaRecord("Increments", "ID='" + IDIncrement + "'", IDIncrement, "") Then
                 Dim append_Table() As String = {""}
                 Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 11, append_Table)
             Else
@@ -69,7 +69,7 @@ Public Class IncrementsControl
         GetIncrementsControl().IncrementsNavigator.BindingSource.Position = DeviceDataSet.Tables(IncrementsTable).Rows.Count - 1
         AggiornaItemsDaRules()
         SetChangedflag(True)
-        CommitmodificaFilesuDB_new()
+        frmDeviceEditor.MakeSaveButtonsAvailable(False)
         AggiornaStatoPulsanti()
 
     End Sub
@@ -88,7 +88,7 @@ Public Class IncrementsControl
     Private Sub RICERCATO_Increment_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles RICERCATO_Increment.KeyDown
         ' Searches only when Enter is pressed.
         If e.KeyCode = Keys.Enter Then
-            cerca_Navigatore_Text(Me.RICERCATO_Increment.Text, Me.IncrementsNavigator)
+            GeneralControlFind(Me.RICERCATO_Increment.Text, Me.IncrementsNavigator)
         End If
     End Sub
 
@@ -172,7 +172,7 @@ Public Class IncrementsControl
         ' duplicate.
         If ID_Nome_NUOVO.ToUpper = ID_Nome_OLD.ToUpper = False Then
             Dim selez_filtro As String = "ID='" + ID_Nome_NUOVO + "'"
-            If ControlloEsistenza_ID_Tabella("Increments", selez_filtro, ID_Nome_NUOVO, ID_Nome_OLD) Then
+            If uTrovaRecord("Increments", selez_filtro, ID_Nome_NUOVO, ID_Nome_OLD) Then
                 Dim append_Table() As String = {""}
                 Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 11, append_Table)
                 System.Windows.Forms.Cursor.Current = byRefCursor
@@ -217,7 +217,7 @@ Public Class IncrementsControl
         End If
 
         ' Persisted once, after all rows are edited.
-        CommitmodificaFilesuDB_new()
+        frmDeviceEditor.MakeSaveButtonsAvailable(False)
 
         System.Windows.Forms.Cursor.Current = byRefCursor
         bValidanuovonomeIncrement = False
@@ -258,7 +258,7 @@ Public Class IncrementsControl
             drv.Delete()
 
             SetChangedflag(True)
-            CommitmodificaFilesuDB_new()
+            frmDeviceEditor.MakeSaveButtonsAvailable(False)
             AggiornaItemsDaRules()
             AggiornaListaIncrementCollegati()
 
@@ -314,7 +314,7 @@ Public Class IncrementsControl
                                 index = index + 1
                                 ' Rows whose descriptor is neither empty nor Measure_Unit are
                                 ' painted gray. AttivaOggetto refuses to open gray rows.
-                                Dim nondefinito1 As Boolean = (element.Descriptor = Measure_Unit) Or (element.Descriptor = "")
+                                Dim nondefinito1 As Boolean = (element.Descriptor = CurrentCalibrationTypeID) Or (element.Descriptor = "")
                                 For Each cella As DataGridViewCell In IncrementRelatedObjectsList.Rows(index).Cells
                                     If Not nondefinito1 Then
                                         cella.Style.BackColor = Color.Gray
@@ -545,7 +545,7 @@ Public Class IncrementsControl
                 End If
             Next
         Loop While bConsump
-        CommitmodificaFilesuDB_new()
+        frmDeviceEditor.MakeSaveButtonsAvailable(False)
         AggiornaStatoPulsanti()
         CaricaDatiIncremento()
         AggiornaListaIncrementCollegati()
@@ -702,7 +702,7 @@ Public Class IncrementsControl
         ' Rebuilt before committing, so the moved rows drop out of this increment's list.
         AggiornaListaIncrementCollegati()
 
-        CommitmodificaFilesuDB_new()
+        frmDeviceEditor.MakeSaveButtonsAvailable(False)
 
     End Sub
 
@@ -726,10 +726,10 @@ Public Class IncrementsControl
 
                     ' Enter (key code 13) commits the value and reloads the editors. LostFocus
                     ' does the same.
-                    If leggiTextboxtornaDouble(CType(IncrementsNavigator.BindingSource.Current, DataRowView).Row, CType(sender, TextBox), False, "", False, False) Then
+                    If frmS.ValidaCampoScalatura(CType(IncrementsNavigator.BindingSource.Current, DataRowView).Row, CType(sender, TextBox), False, "", False, False) Then
                         CaricaDatiIncremento()
                         SetChangedflag(True)
-                        CommitmodificaFilesuDB_new()
+                        frmDeviceEditor.MakeSaveButtonsAvailable(False)
                     End If
 
                 End If
@@ -751,10 +751,10 @@ Public Class IncrementsControl
                     Exit Sub
                 End If
 
-                If leggiTextboxtornaDouble(CType(IncrementsNavigator.BindingSource.Current, DataRowView).Row, CType(sender, TextBox), False, "", False, False) Then
+                If frmS.ValidaCampoScalatura(CType(IncrementsNavigator.BindingSource.Current, DataRowView).Row, CType(sender, TextBox), False, "", False, False) Then
                     CaricaDatiIncremento()
                     SetChangedflag(True)
-                    CommitmodificaFilesuDB_new()
+                    frmDeviceEditor.MakeSaveButtonsAvailable(False)
                 End If
             End If
         End If
@@ -777,7 +777,7 @@ Public Class IncrementsControl
 
                 ' While typing, the value is read with True as the fifth argument and nothing is
                 ' committed. Saving happens on Enter or when focus leaves.
-                leggiTextboxtornaDouble(CType(IncrementsNavigator.BindingSource.Current, DataRowView).Row, CType(sender, TextBox), False, "", True, False)
+                frmS.ValidaCampoScalatura(CType(IncrementsNavigator.BindingSource.Current, DataRowView).Row, CType(sender, TextBox), False, "", True, False)
 
             End If
         End If
@@ -807,14 +807,14 @@ Public Class IncrementsControl
                                 If Me.AlgebraicIncrement.Checked = True Then
                                     drv("Type") = 0
                                     SetChangedflag(True)
-                                    CommitmodificaFilesuDB_new()
+                                    frmDeviceEditor.MakeSaveButtonsAvailable(False)
                                 End If
                             Else
                                 If Me.AlgebraicIncrement.Checked = True Then
                                 Else
                                     drv("Type") = 1
                                     SetChangedflag(True)
-                                    CommitmodificaFilesuDB_new()
+                                    frmDeviceEditor.MakeSaveButtonsAvailable(False)
                                 End If
                             End If
                         End If

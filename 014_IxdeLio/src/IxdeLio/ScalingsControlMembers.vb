@@ -56,27 +56,11 @@ Partial Module CommonModule
 
     ''' <summary>Each object of the device that uses the scaling idScaling (channels, virtual channels, calibration objects).</summary>
     Public Sub GET_SCALING_related_objects(ByVal dati As DataSet, ByVal idScaling As String, ByVal lista As List(Of _RelatedScaling))
-        For Each tabella As DataTable In dati.Tables
-            Dim colonne As String() = {}
-            If tabella.TableName = "Channels" Then
-                colonne = {"Channel_ScalingID"}
-            ElseIf tabella.TableName = "VirtualChannels" Then
-                colonne = {"VirtualChannel_ScalingID"}
-            ElseIf tabella.TableName.StartsWith("Calibration") AndAlso tabella.TableName <> "CalibrationScalings" Then
-                colonne = {"Var_ScalingID", "BreakPoint1_ScalingID", "BreakPoint2_ScalingID", "BreakPoint3_ScalingID"}
-            End If
-            For parte As Integer = 0 To colonne.Length - 1
-                If Not tabella.Columns.Contains(colonne(parte)) Then Continue For
-                For Each riga As DataRow In tabella.Rows
-                    If riga.RowState = DataRowState.Deleted OrElse StringaNonNull(riga, colonne(parte)) <> idScaling Then Continue For
-                    Dim usato As New _RelatedScaling With {.tableName = tabella.TableName, .Descriptor = StringaNonNull(riga, "CalibrationTypeID"), .Dimension = parte}
-                    usato.factoryName = StringaNonNull(riga, If(parte = 0, "FactoryName", "BreakPoint" & parte & "_FactoryName"))
-                    If usato.factoryName = "" Then usato.factoryName = StringaNonNull(riga, "FactoryName")
-                    usato.ScalingOFFSET = CInt(Val(StringaNonNull(riga, "TabAdr")))
-                    usato.IndexDim1 = CInt(Val(StringaNonNull(riga, "OffsetByte")))
-                    lista.Add(usato)
-                Next
-            Next
+        For Each uso As KeyValuePair(Of DataRow, Integer) In OggettiCollegati(dati, "ScalingID", idScaling)
+            Dim riga As DataRow = uso.Key
+            Dim nome As String = StringaNonNull(riga, If(uso.Value = 0, "FactoryName", "BreakPoint" & uso.Value & "_FactoryName"))
+            lista.Add(New _RelatedScaling With {.tableName = riga.Table.TableName, .factoryName = If(nome = "", StringaNonNull(riga, "FactoryName"), nome), .Descriptor = StringaNonNull(riga, "CalibrationTypeID"),
+                .Dimension = uso.Value, .ScalingOFFSET = CInt(Val(StringaNonNull(riga, "TabAdr"))), .IndexDim1 = CInt(Val(StringaNonNull(riga, "OffsetByte")))})
         Next
     End Sub
 
