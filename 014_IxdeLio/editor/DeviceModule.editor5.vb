@@ -15,6 +15,11 @@ Partial Module DeviceModule
         Return testo.Replace("[", "[[]").Replace("#", "[#]")
     End Function
 
+    ''' <summary>Enter in a list's search box reaches its KeyDown (the search) instead of the dialog's buttons.</summary>
+    Public Sub SearchText_PreviewKeyDown(ByVal sender As Object, ByVal e As PreviewKeyDownEventArgs)
+        If e.KeyCode = Keys.Enter Then e.IsInputKey = True
+    End Sub
+
     ''' <summary>Adds each value of the column of the table (when there is one) as a key, once.</summary>
     Public Sub CreateUnorderedKeyCollection(ByVal chiavi As Dictionary(Of String, String), ByVal tabella As DataTable, ByVal colonna As String, ByVal svuota As Boolean)
         If svuota Then chiavi.Clear()

@@ -43,7 +43,7 @@ Partial Class ArrayContainerControl
         TypeIDList.Clear()
         ' Init must come before the Notes box is built, because the box font is scaled by
         ' ArrayBar.FontScale.
-        ArrayBar.Init("", 1, FontScale)
+        ArrayBar.Init("", 1, PropertyControlFontSize)
 
         Dim AvailableGroups As New Dictionary(Of Integer, ValnoTix.Types.propertyGroup)
 
@@ -100,7 +100,7 @@ Partial Class ArrayContainerControl
 
         '****************NOTES*********************************
         Dim NotesProps As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
-        Dim txtMulti As New MultiLineTextBox(FontScale)
+        Dim txtMulti As New MultiLineTextBox(PropertyControlFontSize)
         txtMulti.Name = "Notes"
         txtMulti.Font = New Font(txtMulti.Font.FontFamily, txtMulti.Font.Size * ArrayBar.FontScale)
         ' The value is ten times the scaled font size. An 8.25 pt font at scale 1 gives CInt(82.5)

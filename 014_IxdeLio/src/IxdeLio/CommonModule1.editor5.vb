@@ -1,8 +1,14 @@
 Imports CalneZa.StringModule
 
 Namespace IxdeLio
-''' <summary>The rule the panels' text boxes check their values by.</summary>
+''' <summary>The rule the panels' text boxes check their values by, and the texts of their property grids.</summary>
 Partial Module CommonModule1
+
+    ''' <summary>
+    ''' The property grids' and their text boxes' menu texts (ValnoTix: CUT, COPY, PASTE), one table for every panel; the
+    ''' menu files hold none, so the grids show the keys.
+    ''' </summary>
+    Public ReadOnly PropertyControlFontSize As New Dictionary(Of String, String)
 
     ''' <summary>
     ''' A box's value: an address or memory-map value an 0x hex number, a value any number, a size a whole number above 0

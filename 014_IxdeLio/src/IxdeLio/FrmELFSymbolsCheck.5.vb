@@ -131,7 +131,7 @@ Partial Public Class FrmELFSymbolsCheck
             End If
         End If
 
-        Select Case TabCorrente.Tabella.TableName
+        Select Case CurrentTable.TableName
             Case "Channels"
                 Dim KnownVar As Boolean = VariabileConosciuta(CStr(row("FactoryName")))
                 Dim OldType As Integer = CInt(row("Type"))
@@ -364,7 +364,7 @@ Partial Public Class FrmELFSymbolsCheck
             DataElementChild = New ElfClass.ELFChildType With {.NewName = ""}
             Dim depth_parent As Boolean = True
             Dim depth_ainiziare As Integer = 2
-            Dim currentTableInModify As String = TabCorrente.Tabella.TableName
+            Dim currentTableInModify As String = CurrentTable.TableName
             Select Case currentTableInModify
                 Case "Channels"
                     depth_ainiziare = 8
@@ -374,7 +374,7 @@ Partial Public Class FrmELFSymbolsCheck
                     depth_parent = False
             End Select
 
-            Progetto.FileElf.Naviga2(NomeDtb, depth_parent, depth_ainiziare, PItemFind, LocFactoryName, DataElementChild)
+            ElfClassObject.Naviga2(NomeDtb, depth_parent, depth_ainiziare, PItemFind, LocFactoryName, DataElementChild)
 
             If PItemFind = -1 Then
                 Return True
@@ -489,7 +489,7 @@ Partial Public Class FrmELFSymbolsCheck
                 NByteSingleValue = NByte
                 If NByteSingleValue > 0 Then TotalArrayElements = CInt(NByte / NByteSingleValue)
 
-                If TabCorrente.Tabella.TableName = "Channels" Then
+                If CurrentTable.TableName = "Channels" Then
                     Dim rowcanale As DataRow = CType(MyObjectsNavigator.BindingSource.Current, DataRowView).Row
                     ' A type 1024 channel is stored as 1-byte elements, so its element count
                     ' equals NByte.

@@ -97,7 +97,7 @@ Partial Public Class FrmELFSymbolsCheck
         CurrentTableGrid.Visible = False
         Dim IndiceSezione As Integer = DataModule.CurrentSectionIndex
         Dim IsCalibration, IsCalibrationTable As Boolean
-        Select Case DataModule.CurrentTable.TableName
+        Select Case CurrentTable.TableName
             ' Only these calibration tables get both calibration flags on the new row.
             Case "CalibrationSharedAxes", "CalibrationCurves", "CalibrationMaps", "CalibrationCuboids", "CalibrationTypes"
                 IsCalibration = True
@@ -106,12 +106,12 @@ Partial Public Class FrmELFSymbolsCheck
                 IsCalibration = False
                 IsCalibrationTable = False
         End Select
-        RowRugIndex = TableModule.AddSymbolRow(DataModule.CurrentTable, "", "", "", "", "", 1, 1, "", "", IndiceSezione, 0.0, "", 0, 1, False, 0, True, "", IsCalibration, IsCalibrationTable, False, False)
-        DataModule.CurrentTable.AcceptChanges()
+        RowRugIndex = TableModule.AddSymbolRow(CurrentTable, "", "", "", "", "", 1, 1, "", "", IndiceSezione, 0.0, "", 0, 1, False, 0, True, "", IsCalibration, IsCalibrationTable, False, False)
+        CurrentTable.AcceptChanges()
         ' The two image arrays hold one byte per table row. They are rebuilt after every add or
         ' delete so their length matches the row count.
-        ReDim WaveTableUpImage(DataModule.CurrentTable.Rows.Count - 1)
-        ReDim WaveTableDownImage(DataModule.CurrentTable.Rows.Count - 1)
+        ReDim WaveTableUpImage(CurrentTable.Rows.Count - 1)
+        ReDim WaveTableDownImage(CurrentTable.Rows.Count - 1)
         CurrentTableGrid.Visible = True
         CurrentTableGrid.Enabled = True
         CorreggiRappresentazioneVerticalScrollBarDataGridView(CurrentTableGrid)
@@ -165,7 +165,7 @@ Partial Public Class FrmELFSymbolsCheck
             Parametri(0) = CStr(RigheDaEliminare.Count)
             ' DefaultButton2 makes No the default answer, so pressing Enter does not delete.
             If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 3, Parametri) = MsgBoxResult.Yes Then
-                MessageModule.WriteLog("eliminazione - inizio", True)
+                CalneZa.MessageModule.WriteLog("eliminazione - inizio", True)
                 Me.Refresh()
                 System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
                 CurrentTableGrid.Enabled = False
@@ -176,8 +176,8 @@ Partial Public Class FrmELFSymbolsCheck
                 UpdateProgressBar.Value = 0
                 UpdateProgressBar.Visible = True
                 Me.Refresh()
-                If DataModule.CurrentTable.Columns.Contains("TabAdr") Then
-                    MessageModule.WriteLog("eliminazione - inizio eliminazione righe", False)
+                If CurrentTable.Columns.Contains("TabAdr") Then
+                    CalneZa.MessageModule.WriteLog("eliminazione - inizio eliminazione righe", False)
                     ' DataRow references are gathered before any Delete. Deleting and accepting
                     ' changes removes rows from the bound view, so grid rows read afterwards would
                     ' point at shifted or missing items.
@@ -187,15 +187,15 @@ Partial Public Class FrmELFSymbolsCheck
                         IndiceRiga += 1
                         RigheDati(IndiceRiga) = CType(RigaGriglia.DataBoundItem, DataRowView).Row
                     Next
-                    MessageModule.WriteLog("eliminazione - fine lista righe", False)
+                    CalneZa.MessageModule.WriteLog("eliminazione - fine lista righe", False)
                     For i = 0 To UBound(RigheDati)
                         RigheDati(i).Delete()
                         UpdateProgressBar.Value = i + 1
                         UpdateProgressBar.Refresh()
                     Next
-                    MessageModule.WriteLog("eliminazione - fine eliminazione righe", False)
-                    DataModule.CurrentTable.AcceptChanges()
-                    MessageModule.WriteLog("eliminazione - acceptchanges finito", False)
+                    CalneZa.MessageModule.WriteLog("eliminazione - fine eliminazione righe", False)
+                    CurrentTable.AcceptChanges()
+                    CalneZa.MessageModule.WriteLog("eliminazione - acceptchanges finito", False)
                     ' After removal, TabAdr is renumbered to match grid position 0..n-1. Only
                     ' cells that differ are written.
                     For i = 0 To CurrentTableGrid.Rows.Count - 1
@@ -205,10 +205,10 @@ Partial Public Class FrmELFSymbolsCheck
                             CurrentTableGrid.Rows(i).Cells("TabAdr").Value = i
                         End If
                     Next
-                    MessageModule.WriteLog("eliminazione - rinumerazione tabadr terminata", False)
-                    GlobalModule.SetDataModified(True)
+                    CalneZa.MessageModule.WriteLog("eliminazione - rinumerazione tabadr terminata", False)
+                    SetChangedflag(True)
                 Else
-                    MessageModule.WriteLog("eliminazione - inizio eliminazione righe", False)
+                    CalneZa.MessageModule.WriteLog("eliminazione - inizio eliminazione righe", False)
                     ' This branch is for tables without TabAdr. Nothing is renumbered and the
                     ' progress bar is not advanced.
                     Dim RigheDati(RigheDaEliminare.Count - 1) As DataRow
@@ -217,18 +217,18 @@ Partial Public Class FrmELFSymbolsCheck
                         IndiceRiga += 1
                         RigheDati(IndiceRiga) = CType(RigaGriglia.DataBoundItem, DataRowView).Row
                     Next
-                    MessageModule.WriteLog("eliminazione - fine lista righe", False)
+                    CalneZa.MessageModule.WriteLog("eliminazione - fine lista righe", False)
                     For i = 0 To UBound(RigheDati)
                         RigheDati(i).Delete()
                     Next
-                    MessageModule.WriteLog("eliminazione - fine eliminazione righe", False)
-                    DataModule.CurrentTable.AcceptChanges()
-                    GlobalModule.SetDataModified(True)
+                    CalneZa.MessageModule.WriteLog("eliminazione - fine eliminazione righe", False)
+                    CurrentTable.AcceptChanges()
+                    SetChangedflag(True)
                 End If
-                MessageModule.WriteLog("eliminazione - righe dtb  " & Str(DataModule.CurrentTable.Rows.Count), False)
-                MessageModule.WriteLog("eliminazione - righe grid " & Str(CurrentTableGrid.Rows.Count), False)
-                ReDim WaveTableUpImage(DataModule.CurrentTable.Rows.Count - 1)
-                ReDim WaveTableDownImage(DataModule.CurrentTable.Rows.Count - 1)
+                CalneZa.MessageModule.WriteLog("eliminazione - righe dtb  " & Str(CurrentTable.Rows.Count), False)
+                CalneZa.MessageModule.WriteLog("eliminazione - righe grid " & Str(CurrentTableGrid.Rows.Count), False)
+                ReDim WaveTableUpImage(CurrentTable.Rows.Count - 1)
+                ReDim WaveTableDownImage(CurrentTable.Rows.Count - 1)
                 UpdateProgressBar.Visible = False
                 CurrentTableGrid.Enabled = True
                 CurrentTableGrid.Visible = True
@@ -237,7 +237,7 @@ Partial Public Class FrmELFSymbolsCheck
                 System.Windows.Forms.Cursor.Current = Cursors.Default
             End If
         End If
-        MessageModule.WriteLog("eliminazione - fine modifica", False)
+        CalneZa.MessageModule.WriteLog("eliminazione - fine modifica", False)
         CurrentTableGrid.Refresh()
         ModificaInterfacciaInBaseAPresenzaErrori(ErroriPresenti)
         ' The selection stays at the same index if that row still exists. Otherwise it falls back
@@ -251,7 +251,7 @@ Partial Public Class FrmELFSymbolsCheck
         End If
         AggiornaUIDaDatabase(False)
         NameSearchGroupVisibility()
-        MessageModule.WriteLog("eliminazione - fine operazioni conclusive", False)
+        CalneZa.MessageModule.WriteLog("eliminazione - fine operazioni conclusive", False)
 
     End Sub
 

@@ -29,14 +29,14 @@ Partial Public Class FrmELFSymbolsCheck
 
     Public Sub New()
         InitializeComponent()
-        AddHandler RICERCATO.Control.PreviewKeyDown, AddressOf MdlELFSymbols.SearchText_PreviewKeyDown
-        RICERCATO.ToolTipText = MdlELFSymbols.SearchToolTipText
+        AddHandler RICERCATO.Control.PreviewKeyDown, AddressOf SearchText_PreviewKeyDown
+        RICERCATO.ToolTipText = SearchToolTipText
         _arrayIndexes = New Integer(0) {}
         RicercatoIcon.ToolTipText = GetLangItem(Me.Name, "SearchText", Nothing)
         _lfn = New List(Of String)
         ' FactoryName values are copied once at construction. Rows added later are not in _lfn.
-        For m As Integer = 0 To MdlELF.CurrentTable.Rows.Count - 1
-            _lfn.Add(CStr(MdlELF.CurrentTable.Rows(m)("FactoryName")))
+        For m As Integer = 0 To CurrentTable.Rows.Count - 1
+            _lfn.Add(CStr(CurrentTable.Rows(m)("FactoryName")))
         Next
         Carico_lingua_form(MdlLanguage.CurrentLanguage, MdlELF.LanguageDataSet, Me, "frmELFSymbolsCheck", True)
     End Sub
@@ -46,14 +46,14 @@ Partial Public Class FrmELFSymbolsCheck
         If RealTimeSearch.Checked Then
             ' The setting is stored as the string "True" or "False".
             GeneralSettings.SetGeneralSetting("RealTimeSearch", New JalroTec(Boolean.TrueString))
-            MdlELF.RealTimeSearchEnabled = True
+            RealTimeSearchEnabled = True
             Dim s As String = NewName.Text
             ' Turning real-time search on runs a search at once with the current text. Turning it
             ' off leaves the list as it is.
             AggiornaListaVariabili(s, False)
         Else
             GeneralSettings.SetGeneralSetting("RealTimeSearch", New JalroTec(Boolean.FalseString))
-            MdlELF.RealTimeSearchEnabled = False
+            RealTimeSearchEnabled = False
         End If
     End Sub
     Private Sub SearchModeRegExp_CheckedChanged(sender As Object, e As EventArgs) Handles SearchModeRegExp.CheckedChanged
@@ -104,18 +104,18 @@ Partial Public Class FrmELFSymbolsCheck
         ' The scrollbar is disabled first. VerificaAbilitazioneArrayPortionScrollBar re-enables it
         ' only when array mode is on and max size is off.
         ArrayPortionScrollbar.Enabled = False
-        If MdlELFSymbols.UseMaxSize <> frmELFSymbolsCheck_UseMaxSize.Checked Then
-            MdlELFSymbols.UseMaxSize = frmELFSymbolsCheck_UseMaxSize.Checked
+        If globale.UseMaxSize <> frmELFSymbolsCheck_UseMaxSize.Checked Then
+            globale.UseMaxSize = frmELFSymbolsCheck_UseMaxSize.Checked
             ' The flag is True only when the checkbox differs from the value stored in the current
             ' row.
-            _useMaxSizeChanged = (MdlELFSymbols.UseMaxSize <> CBool(CurrentTableGrid.CurrentRow.Cells("UseMaxSize").Value))
+            _useMaxSizeChanged = (globale.UseMaxSize <> CBool(CurrentTableGrid.CurrentRow.Cells("UseMaxSize").Value))
             ' With max size on, the portion is pinned to the full array.
-            If MdlELFSymbols.UseMaxSize Then ArrayPortionScrollbar.Value = ArrayPortionScrollbar.Maximum
+            If globale.UseMaxSize Then ArrayPortionScrollbar.Value = ArrayPortionScrollbar.Maximum
         End If
         ' The size is the element size times the element count, so 4 bytes times 10 elements gives
         ' "40". Str puts a leading space before positive numbers and Trim removes it. The label is
         ' written only when it differs, so TextChanged fires only on a real change.
-        If SizeLab.Text <> Trim(Str(MdlELFSymbols.ElementSize * ArrayPortionScrollbar.Value)) Then SizeLab.Text = Trim(Str(MdlELFSymbols.ElementSize * ArrayPortionScrollbar.Value)) 'forza snap count in fase di start
+        If SizeLab.Text <> Trim(Str(globale.ELFVarSize * ArrayPortionScrollbar.Value)) Then SizeLab.Text = Trim(Str(globale.ELFVarSize * ArrayPortionScrollbar.Value)) 'forza snap count in fase di start
         SistemaAspettoArrayPortionScrollBarESize()
         VerificaAbilitazioneArrayPortionScrollBar()
         VerificaAbilitazioneComandoAggiorna()
@@ -149,18 +149,18 @@ Partial Public Class FrmELFSymbolsCheck
     Public Sub VerificavisibilityUseMaxSize()
         ' Tables without a UseMaxSize column never show the checkbox.
         If CurrentTableGrid.Columns.Contains("UseMaxSize") Then
-            frmELFSymbolsCheck_UseMaxSize.Visible = MdlELFSymbols.ArrayModeEnabled And ListsTabControl.SelectedTab.Name = "Strutturata"
+            frmELFSymbolsCheck_UseMaxSize.Visible = globale.IsArray And ListsTabControl.SelectedTab.Name = "Strutturata"
         Else
             frmELFSymbolsCheck_UseMaxSize.Visible = False
         End If
     End Sub
     Public Sub VerificaVisibilityArrayPortionScrollBar()
-        ArrayPortionScrollbar.Visible = MdlELFSymbols.ArrayModeEnabled And ListsTabControl.SelectedTab.Name = "Strutturata"
+        ArrayPortionScrollbar.Visible = globale.IsArray And ListsTabControl.SelectedTab.Name = "Strutturata"
     End Sub
     Public Sub VerificaAbilitazioneArrayPortionScrollBar()
         ' Max size fixes the count at the scrollbar maximum, so the bar is enabled only when array
         ' mode is on and max size is off.
-        ArrayPortionScrollbar.Enabled = MdlELFSymbols.ArrayModeEnabled And Not MdlELFSymbols.UseMaxSize
+        ArrayPortionScrollbar.Enabled = globale.IsArray And Not globale.UseMaxSize
     End Sub
     Public Sub VerificaAbilitazioneComandoAggiorna()
     End Sub
@@ -216,12 +216,12 @@ Partial Public Class FrmELFSymbolsCheck
             BreakPoint1_Count.Enabled = False
             BreakPoint2_Count.Enabled = False
             ' Channels offer no type choice and no dimensions.
-            If MdlELF.CurrentTable.TableName = "Channels" Then
+            If CurrentTable.TableName = "Channels" Then
                 TYPES_LIST.Visible = False
                 Dimensionslayout.Visible = False
             Else
                 TYPES_LIST.Visible = True
-                Select Case MdlELF.CurrentTable.TableName
+                Select Case CurrentTable.TableName
                     Case "CalibrationValues"
                         FillDataCombo(DatasetFSC_ECT, TYPES_LIST)
                         Dimensionslayout.Visible = False
@@ -231,7 +231,7 @@ Partial Public Class FrmELFSymbolsCheck
                         ' of both. For example, a 2-byte curve offers 04, 64 and 74.
                         Select Case nbytesinglevalue
                             Case 1
-                                Select Case MdlELF.CurrentTable.TableName
+                                Select Case CurrentTable.TableName
                                     Case "CalibrationSharedAxes"
                                         GetMore("(Type='CalibrationObjectType') AND (ID='60')", DatasetFSC)
                                         FillDataCombo(DatasetFSC, TYPES_LIST)
@@ -246,7 +246,7 @@ Partial Public Class FrmELFSymbolsCheck
                                         FillDataCombo(DatasetFSC_CUB, TYPES_LIST)
                                 End Select
                             Case 2
-                                Select Case MdlELF.CurrentTable.TableName
+                                Select Case CurrentTable.TableName
                                     Case "CalibrationSharedAxes"
                                         GetMore("(Type='CalibrationObjectType') AND (ID='61')", DatasetFSC)
                                         FillDataCombo(DatasetFSC, TYPES_LIST)
@@ -261,7 +261,7 @@ Partial Public Class FrmELFSymbolsCheck
                                         FillDataCombo(DatasetFSC_CUB, TYPES_LIST)
                                 End Select
                             Case Else
-                                Select Case MdlELF.CurrentTable.TableName
+                                Select Case CurrentTable.TableName
                                     Case "CalibrationSharedAxes"
                                         GetMore("(Type='CalibrationObjectType') AND (ID='60' OR ID='61')", DatasetFSC)
                                         FillDataCombo(DatasetFSC, TYPES_LIST)
@@ -309,7 +309,7 @@ Partial Public Class FrmELFSymbolsCheck
         ' SelectedValue holds a two-digit ID string. CInt turns '07' into 7, so the cases below
         ' compare plain numbers.
         Dim newTypename As Integer = CInt(TYPES_LIST.SelectedValue)
-        Select Case MdlELF.CurrentTable.TableName
+        Select Case CurrentTable.TableName
             Case "CalibrationSharedAxes"
                 ' A shared axis has a single breakpoint count, so every dimension column except
                 ' the first is collapsed.

@@ -75,6 +75,15 @@ Partial Public Class FrmELFSymbolsCheck
     Private _destinationBytes As Byte()
     Private _errorIndexes As Integer()
 
+    ''' <summary>The device table whose names the form checks against the ELF and fills from it (Channels, CalibrationValues ...).</summary>
+    Public CurrentTable As DataTable
+    ''' <summary>The calibration type (its ID) whose objects are checked, "" for all; its address range bounds the ELF variables offered.</summary>
+    Public SelectedTable As String = ""
+    Private SelectedTableStartAddress As Long
+    Private SelectedTableEndAddress As Long = Long.MaxValue
+    Private ShowTabAdrFieldInGrid As Boolean
+    Private RealTimeSearchEnabled As Boolean
+
     ''' <summary>
     ''' Public constants are compiled as literals into calling code. A changed value reaches other
     ''' assemblies only after they are rebuilt.

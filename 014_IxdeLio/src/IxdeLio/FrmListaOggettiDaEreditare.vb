@@ -418,7 +418,7 @@ Public Class FrmListaOggettiDaEreditare
     End Sub
 
     Private Sub FrmListaOggettiDaEreditare_Load(eventSender As Object, eventArgs As System.EventArgs) Handles Me.Load
-        AddHandler RICERCATO.Control.PreviewKeyDown, AddressOf CR_EndEdit
+        AddHandler RICERCATO.Control.PreviewKeyDown, AddressOf SearchText_PreviewKeyDown
         RICERCATO.ToolTipText = SearchToolTipText
         ' The grids must be loaded before RefreshCampi reads their rows. The flag is set only
         ' afterwards, so selection events raised during loading are ignored.
@@ -431,11 +431,6 @@ Public Class FrmListaOggettiDaEreditare
             RicercaSecca_Eredita(LikeStringWildcardsPlain(UCase(Trim(My_SourceName))))
         End If
     End Sub
-    ''' <summary>Enter in the search box reaches its KeyDown (the search) instead of the form's buttons.</summary>
-    Private Sub CR_EndEdit(sender As Object, e As PreviewKeyDownEventArgs)
-        If e.KeyCode = Keys.Enter Then e.IsInputKey = True
-    End Sub
-
     Private Sub RICERCATO_KeyDown(sender As Object, e As KeyEventArgs) Handles RICERCATO.KeyDown
         Select Case e.KeyCode
             Case Keys.Enter

@@ -43,10 +43,10 @@ Public Class ListaVariabiliElfe
         End If
         ' Needs grid columns named NByte, ELFVarType, Address and FactoryName. CByte below throws,
         ' uncaught, outside 0..255.
-        CacheVariabili.Variabile_Corrente.addressInt = CInt(ListaElfa.Rows(riga).Cells("NByte").Value)
-        ElfSymbolsForm.AggiornaTipoInListaCode(CacheVariabili.Variabile_Corrente.addressInt, 0)
-        CacheVariabili.Variabile_Corrente.indexvartype = CByte(ListaElfa.Rows(riga).Cells("ELFVarType").Value)
-        CacheVariabili.Variabile_Corrente.address = CStr(ListaElfa.Rows(riga).Cells("Address").Value)
+        globale.ELFVarSize = CInt(ListaElfa.Rows(riga).Cells("NByte").Value)
+        ElfSymbolsForm.AggiornaTipoInListaCode(globale.ELFVarSize, 0)
+        globale.ELFVarSignChar = CByte(ListaElfa.Rows(riga).Cells("ELFVarType").Value)
+        globale.ELFVarAddress = CStr(ListaElfa.Rows(riga).Cells("Address").Value)
         ElfSymbolsForm.NewName.Text = CStr(ListaElfa.Rows(riga).Cells("FactoryName").Value)
         Dim nuovaselezione As Boolean = True
         If Not ElfSymbolsForm.MyObjectsNavigator.BindingSource.Current Is Nothing Then

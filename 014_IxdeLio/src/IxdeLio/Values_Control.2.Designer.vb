@@ -29,7 +29,7 @@ Partial Class Values_Control
         RICERCATO_Value.ToolTipText = UnitInputSpecString
         InitSearchControl(Me)
 
-        Carico_lingua_form(CUSTOM_MODULE_NAME, TRASLATION_FILE_NAME, Me, frmDeviceEditor.Name, True)
+        Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, frmDeviceEditor.Name, True)
 
         Values_Navigator.Visible = True
         Values_Pulsante_validazione.Text = GetLangItem(frmDeviceEditor.Name, "CMD45", Nothing)
@@ -47,7 +47,7 @@ Partial Class Values_Control
         Dim i As Integer
 
         For Each Riga As DataRow In Guest.DefaultView.ToTable.Rows
-            TypeNameList.Add(Riga("L" & Trim(Str(Last_Used_Language))))
+            TypeNameList.Add(Riga("L" & Trim(Str(SharedVars.extern_Selected_Language))))
             TypeIDList.Add(Riga("ID"))
         Next
 
@@ -64,7 +64,7 @@ Partial Class Values_Control
         End If
 
         '**** variabli
-        ValuesBar.Init(GetLangItem("frmDeviceEditor", "LABEL_CH_PROPERTYMAINBAND", Nothing), 1, SHORT_PRE_VALUES_TABNAME)
+        ValuesBar.Init(GetLangItem("frmDeviceEditor", "LABEL_CH_PROPERTYMAINBAND", Nothing), 1, PropertyControlFontSize)
 
         Dim tmpPropertyGroups = New Dictionary(Of Integer, propertyGroup)
         Dim tmpPropertyItems As Dictionary(Of Integer, propertyItem)
@@ -92,8 +92,8 @@ Partial Class Values_Control
         '-------- tab nomi
         tmpPropertyItems = New Dictionary(Of Integer, propertyItem)
 
-        tmpPropertyItems.Add(15, New propertyItem("VarNameL" & Trim(Str(Last_Used_Language)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, True, True))
-        tmpPropertyItems.Add(16, New propertyItem("DescL" & Trim(Str(Last_Used_Language)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, True, True))
+        tmpPropertyItems.Add(15, New propertyItem("VarNameL" & Trim(Str(SharedVars.extern_Selected_Language)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, True, True))
+        tmpPropertyItems.Add(16, New propertyItem("DescL" & Trim(Str(SharedVars.extern_Selected_Language)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, True, True))
         '-----------ASAP3 tab 
         tmpPropertyItems.Add(17, New propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, "", Nothing, ENABLEASAP3, ENABLEASAP3, Nothing, Nothing))
         tmpPropertyItems.Add(18, New propertyItem("ASAP3UsesELFAddress", GetLangItem("frmDeviceEditor", "LABEL_C_ASAP3USESELFADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, ENABLEASAP3, ENABLEASAP3))
@@ -141,7 +141,7 @@ Partial Class Values_Control
         '----------------------tab note
         tmpPropertyItems = New Dictionary(Of Integer, propertyItem)
 
-        Dim tmpMultilineTextBox = New MultiLineTextBox(SHORT_PRE_VALUES_TABNAME)
+        Dim tmpMultilineTextBox = New MultiLineTextBox(PropertyControlFontSize)
         tmpMultilineTextBox.Name = "Notes"
         tmpMultilineTextBox.Font = New Font(tmpMultilineTextBox.Font.FontFamily, tmpMultilineTextBox.Font.Size * ValuesBar.FontScale)
         tmpPropertyItems.Add(70, New propertyItem("Notes", GetLangItem("frmDeviceEditor", "LABEL_C_NOTES", Nothing),

@@ -129,7 +129,7 @@ Partial Public Class BpControl
         MonoIDList.Add(4)
 
         '###### inizialiamo e definiamo la propertycontrol
-        BpBar.Init("", 1.0, New Dictionary(Of String, String))
+        BpBar.Init("", 1.0, PropertyControlFontSize)
         Dim mypropertyGroups As New Dictionary(Of Integer, ValnoTix.Types.propertyGroup)
 
         '###### gruppo principale ######################################################################################

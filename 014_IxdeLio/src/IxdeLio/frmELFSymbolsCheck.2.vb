@@ -101,30 +101,30 @@ Partial Public Class FrmELFSymbolsCheck
                 .Columns.Add(Dc_ListaBruta)
 
                 If Chiave <> "" Then
-                    Dim VariablesElf As Integer = UBound(CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale)
+                    Dim VariablesElf As Integer = UBound(ElfClassObject.ListaVariabiliElfOriginale)
                     For cont = 0 To VariablesElf
 
                         ' Only symbols whose address lies within ElfAddressMin and ElfAddressMax,
                         ' both ends included, are considered.
-                        If CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.Address >= ElfTools.ElfModule.ElfAddressMin And CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.Address <= ElfTools.ElfModule.ElfAddressMax Then
+                        If ElfClassObject.ListaVariabiliElfOriginale(cont).DaDll.Address >= ElfTools.ElfModule.ElfAddressMin And ElfClassObject.ListaVariabiliElfOriginale(cont).DaDll.Address <= ElfTools.ElfModule.ElfAddressMax Then
 
-                            If CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.Name Like TESTO Then
+                            If ElfClassObject.ListaVariabiliElfOriginale(cont).DaDll.Name Like TESTO Then
 
                                 ' An exact match clears every row gathered so far, and the loop
                                 ' ends once it is added, so the table then holds that symbol
                                 ' alone.
-                                If CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.Name = Chiave Then 'exact match has a priority for adding data in list, so everything is deleted
+                                If ElfClassObject.ListaVariabiliElfOriginale(cont).DaDll.Name = Chiave Then 'exact match has a priority for adding data in list, so everything is deleted
                                     .Rows.Clear()
                                 End If
 
                                 Dim Dr_List As DataRow = .NewRow
-                                Dr_List.Item("FactoryName") = CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.Name
-                                Dr_List.Item("Address") = "0x" & FixedSizeAddressHex(CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.Address, 4)
-                                Dr_List.Item("NByte") = CStr(CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.byteSize)
-                                Dr_List.Item("ELFVarType") = CStr(CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.flagELFVarType).Trim
+                                Dr_List.Item("FactoryName") = ElfClassObject.ListaVariabiliElfOriginale(cont).DaDll.Name
+                                Dr_List.Item("Address") = "0x" & FixedSizeAddressHex(ElfClassObject.ListaVariabiliElfOriginale(cont).DaDll.Address, 4)
+                                Dr_List.Item("NByte") = CStr(ElfClassObject.ListaVariabiliElfOriginale(cont).DaDll.byteSize)
+                                Dr_List.Item("ELFVarType") = CStr(ElfClassObject.ListaVariabiliElfOriginale(cont).DaDll.flagELFVarType).Trim
                                 .Rows.Add(Dr_List)
 
-                                If CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.Name = Chiave Then
+                                If ElfClassObject.ListaVariabiliElfOriginale(cont).DaDll.Name = Chiave Then
                                     Exit For
                                 End If
 

@@ -114,12 +114,12 @@ Partial Public Class FrmELFSymbolsCheck
                 ' A symbol counts as used when the current table has a row with that FactoryName
                 ' that also passes the table's active view filter.
                 Dim CondizioneSuFiltro As String = ""
-                If TabellaCorrente.DefaultView.RowFilter <> "" Then
-                    CondizioneSuFiltro = " AND " & TabellaCorrente.DefaultView.RowFilter
+                If CurrentTable.DefaultView.RowFilter <> "" Then
+                    CondizioneSuFiltro = " AND " & CurrentTable.DefaultView.RowFilter
                 End If
                 ' Single quotes are doubled so that names containing them stay valid inside the
                 ' Select expression.
-                Dim TrovatoElemento() As DataRow = TabellaCorrente.Select("FactoryName = '" & CStr(tmpds.Tables("ListaBruta").Rows(cntr)("FactoryName")).Replace("'", "''") & "'" & CondizioneSuFiltro)
+                Dim TrovatoElemento() As DataRow = CurrentTable.Select("FactoryName = '" & CStr(tmpds.Tables("ListaBruta").Rows(cntr)("FactoryName")).Replace("'", "''") & "'" & CondizioneSuFiltro)
                 If TrovatoElemento.Length > 0 Then
                     tmpds.Tables("ListaBruta").Rows(cntr)("Used") = "X"
                     UltimaRigaUsata = cntr
@@ -311,7 +311,7 @@ Partial Public Class FrmELFSymbolsCheck
                     figliotrovato.NewName = ""
                     Dim blnCaseSensitiveSearch As Boolean = True
                     Dim lngType As Integer = 2
-                    Select Case TabellaCorrente.TableName
+                    Select Case CurrentTable.TableName
                         Case "Channels"
                             lngType = 8
                             blnCaseSensitiveSearch = False
@@ -366,7 +366,7 @@ Partial Public Class FrmELFSymbolsCheck
                     ' used.
                     If Not CurrentTableGrid.CurrentRow Is Nothing Then
 
-                        If TabellaCorrente.Columns.Contains("NByte") Then
+                        If CurrentTable.Columns.Contains("NByte") Then
                             NCurrent = CInt(CurrentTableGrid.CurrentRow.Cells("NByte").Value)
                         Else
                             NCurrent = totalsize
@@ -420,7 +420,7 @@ Partial Public Class FrmELFSymbolsCheck
 
                     If Not CurrentTableGrid.CurrentRow Is Nothing Then
 
-                        If TabellaCorrente.Columns.Contains("NByte") Then
+                        If CurrentTable.Columns.Contains("NByte") Then
                             NCurrent = CInt(CurrentTableGrid.CurrentRow.Cells("NByte").Value)
                         Else
                             NCurrent = totalsize
@@ -471,7 +471,7 @@ Partial Public Class FrmELFSymbolsCheck
             ' equals the OffsetByte of grid row YpB017VBQ2s. For example, base 0x4000 and row
             ' address 0x4010 give offset 16. This needs exactly one CalibrationTypes row with that
             ' ID.
-            If TabellaCorrente.Columns.Contains("OffsetByte") Then
+            If CurrentTable.Columns.Contains("OffsetByte") Then
                 If CurrentTableGrid.Rows.Count > YpB017VBQ2s Then
                     Dim Rigaoggi As Integer
                     Rigaoggi = CInt(CurrentTableGrid.Rows(YpB017VBQ2s).Cells("OffsetByte").Value)
@@ -500,10 +500,10 @@ Partial Public Class FrmELFSymbolsCheck
             Dim cntr As Integer
             For cntr = 0 To tmpds.Tables("ListaCompleta").Rows.Count - 1
                 Dim CondizioneSuFiltro As String = ""
-                If TabellaCorrente.DefaultView.RowFilter <> "" Then
-                    CondizioneSuFiltro = " AND " & TabellaCorrente.DefaultView.RowFilter
+                If CurrentTable.DefaultView.RowFilter <> "" Then
+                    CondizioneSuFiltro = " AND " & CurrentTable.DefaultView.RowFilter
                 End If
-                Dim TrovatoElemento() As DataRow = TabellaCorrente.Select("FactoryName = '" & CStr(tmpds.Tables("ListaCompleta").Rows(cntr)("FactoryName")).Replace("'", "''") & "'" & CondizioneSuFiltro)
+                Dim TrovatoElemento() As DataRow = CurrentTable.Select("FactoryName = '" & CStr(tmpds.Tables("ListaCompleta").Rows(cntr)("FactoryName")).Replace("'", "''") & "'" & CondizioneSuFiltro)
                 If TrovatoElemento.Length > 0 Then
                     tmpds.Tables("ListaCompleta").Rows(cntr)("Used") = "X"
                     ' Once an offset row is found, UltimaRigaUsata stays -1 and does not compete

@@ -24,7 +24,7 @@ Partial Public Class FrmELFSymbolsCheck
     Private Sub frmELFSymbolsCheck_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs)
         Dim ToCheck As DataTable
         CurrentTableGrid.Enabled = False
-        ToCheck = DbWorkingData.i1QITa0qpm6hgLV7AUhX.J3J0qafrb89.GetChanges
+        ToCheck = CurrentTable.GetChanges
         ' GetChanges returns Nothing when no row was added, changed or deleted. AcceptChanges and
         ' the following call then run only when there is something pending.
         If Not ToCheck Is Nothing Then
@@ -37,15 +37,15 @@ Partial Public Class FrmELFSymbolsCheck
                     Next
                 Next
                 ' Eventuale Commit La modifica è persistente solo in transazione ma la chiusura è senza commit
-                DbWorkingData.i1QITa0qpm6hgLV7AUhX.J3J0qafrb89.AcceptChanges()
+                CurrentTable.AcceptChanges()
                 SetChangedflag(True)
             End If
         End If
         ' 20110221
-        If DbWorkingData.i1QITa0qpm6hgLV7AUhX.J3J0qafrb89.TableName = "CalibrationTypes" Then
+        If CurrentTable.TableName = "CalibrationTypes" Then
             ' The filter on the shared view is cleared only for "CalibrationTypes", so later users
             ' of that table see all rows.
-            DbWorkingData.i1QITa0qpm6hgLV7AUhX.J3J0qafrb89.DefaultView.RowFilter = ""
+            CurrentTable.DefaultView.RowFilter = ""
         End If
 
         MyBase.Dispose()
@@ -88,8 +88,8 @@ Partial Public Class FrmELFSymbolsCheck
 
         OldObjectName = Me.Name
 
-        CommonForms.u7m9xa00ThIPqItsxYvl.C9W0GxHasK9 = DbWorkingData.i1QITa0qpm6hgLV7AUhX.J3J0qafrb89.Columns.Contains("TabAdr")
-        Select Case DbWorkingData.i1QITa0qpm6hgLV7AUhX.J3J0qafrb89.TableName
+        ShowTabAdrFieldInGrid = CurrentTable.Columns.Contains("TabAdr")
+        Select Case CurrentTable.TableName
             Case "CalibrationSharedAxes", "CalibrationCurves", "CalibrationMaps", "CalibrationCuboids"
                 ' Only the shared-axis, curve, map and cuboid tables set this flag.
                 Lh801yAvZgW = True
@@ -172,7 +172,7 @@ Partial Public Class FrmELFSymbolsCheck
         AggiornaUIDaDatabase(False)
 
         ' RealTimeSearch decides whether typing in NewName starts a search on each change.
-        RealTimeSearch.Checked = DbWorkingData.i1QITa0qpm6hgLV7AUhX.Mcj0qumB5Be
+        RealTimeSearch.Checked = RealTimeSearchEnabled
 
         ' 20081014
         NameSearchGroupVisibility()
@@ -367,8 +367,8 @@ Partial Public Class FrmELFSymbolsCheck
 
         ' ReDim without Preserve gives fresh zeroed arrays with one entry per table row. An empty
         ' table gives arrays of length 0.
-        ReDim Pev01b5CtIb(0 To DbWorkingData.i1QITa0qpm6hgLV7AUhX.J3J0qafrb89.Rows.Count - 1)
-        ReDim Aug01BFeKqv(0 To DbWorkingData.i1QITa0qpm6hgLV7AUhX.J3J0qafrb89.Rows.Count - 1)
+        ReDim Pev01b5CtIb(0 To CurrentTable.Rows.Count - 1)
+        ReDim Aug01BFeKqv(0 To CurrentTable.Rows.Count - 1)
         AggiornaColoriRighe()
 
         ' The error bar and buttons are refreshed after the rows have been recoloured.

@@ -30,14 +30,14 @@ Partial Public Class FrmELFSymbolsCheck
         ' These defaults apply when no table is selected: the range starts at 0 and has no upper
         ' bound.
         SelectedTableStartAddress = 0
-        ModuleVariables.SelectedTableEndAddress = Long.MaxValue
+        SelectedTableEndAddress = Long.MaxValue
         If SelectedTable = "" = False Then
             ' The CalibrationTypes table is filtered by its own ID; the other tables are filtered
             ' by the CalibrationTypeID they belong to.
-            If SelectedCalibrationTypeName.TableName = "CalibrationTypes" Then
-                SelectedCalibrationTypeName.DefaultView.RowFilter = "ID='" + SelectedTable + "'"
+            If CurrentTable.TableName = "CalibrationTypes" Then
+                CurrentTable.DefaultView.RowFilter = "ID='" + SelectedTable + "'"
             Else
-                SelectedCalibrationTypeName.DefaultView.RowFilter = "CalibrationTypeID='" + SelectedTable + "'"
+                CurrentTable.DefaultView.RowFilter = "CalibrationTypeID='" + SelectedTable + "'"
                 Dim selectedrow As DataRow()
                 selectedrow = DeviceDataSet.Tables("CalibrationTypes").Select("ID = '" + SelectedTable + "'")
                 If selectedrow.Length = 1 Then
@@ -60,15 +60,15 @@ Partial Public Class FrmELFSymbolsCheck
                 End If
             End If
         End If
-        bindingSource.DataSource = SelectedCalibrationTypeName.DefaultView
+        bindingSource.DataSource = CurrentTable.DefaultView
         MyObjectsNavigator.BindingSource = bindingSource
 
         MyObjectsNavigator.Refresh()
 
         ' Fresh zeroed arrays make every row differ from its painted state, so the next colour
         ' pass repaints all rows.
-        ReDim PreviousErrorArrayRowColored(SelectedCalibrationTypeName.Rows.Count - 1)
-        ReDim PreviousErrorArrayRowColoredPrevState(SelectedCalibrationTypeName.Rows.Count - 1)
+        ReDim PreviousErrorArrayRowColored(CurrentTable.Rows.Count - 1)
+        ReDim PreviousErrorArrayRowColoredPrevState(CurrentTable.Rows.Count - 1)
 
         AggiornaColoriRighe()
 
@@ -98,7 +98,7 @@ Partial Public Class FrmELFSymbolsCheck
         elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).DisplayIndex = ColPosition
         ColPosition = ColPosition + 1
 
-        If SelectedCalibrationTypeName.Columns.Contains("Address") Then
+        If CurrentTable.Columns.Contains("Address") Then
             elfcheckgrid.Columns.Add("Address", GetLangItem("frmELFSymbolsCheck", "CO_ADDRESS", Nothing))
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).DataPropertyName = "Address"
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).ReadOnly = True
@@ -107,7 +107,7 @@ Partial Public Class FrmELFSymbolsCheck
             ColPosition = ColPosition + 1
         End If
 
-        If SelectedCalibrationTypeName.Columns.Contains("NByte") Then
+        If CurrentTable.Columns.Contains("NByte") Then
             elfcheckgrid.Columns.Add("NByte", GetLangItem("frmELFSymbolsCheck", "CO_NBYTE", Nothing))
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).DataPropertyName = "NByte"
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).ReadOnly = True
@@ -116,21 +116,21 @@ Partial Public Class FrmELFSymbolsCheck
             ColPosition = ColPosition + 1
         End If
 
-        If SelectedCalibrationTypeName.Columns.Contains("OffsetByte") Then
+        If CurrentTable.Columns.Contains("OffsetByte") Then
             elfcheckgrid.Columns.Add("OffsetByte", GetLangItem("frmELFSymbolsCheck", "CO_OFFSETBYTE", Nothing))
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).DataPropertyName = "OffsetByte"
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).ReadOnly = True
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).Visible = False
         End If
 
-        If SelectedCalibrationTypeName.Columns.Contains("NByteSingleValue") Then
+        If CurrentTable.Columns.Contains("NByteSingleValue") Then
             elfcheckgrid.Columns.Add("NByteSingleValue", GetLangItem("frmELFSymbolsCheck", "CO_NBYTESINGLEVALUE", Nothing))
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).DataPropertyName = "NByteSingleValue"
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).ReadOnly = True
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).Visible = False
         End If
 
-        If SelectedCalibrationTypeName.Columns.Contains("Signed") Then
+        If CurrentTable.Columns.Contains("Signed") Then
             elfcheckgrid.Columns.Add("Signed", GetLangItem("frmELFSymbolsCheck", "CO_SIGNED", Nothing))
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).DataPropertyName = "Signed"
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).ReadOnly = True
@@ -143,14 +143,14 @@ Partial Public Class FrmELFSymbolsCheck
         ' checked.
         For ii As Integer = 0 To ModuleVariables.Configuration.maxDBTableVariableCount
             Dim nomecol As String = "VarNameL" + Trim(Str(ii))
-            If SelectedCalibrationTypeName.Columns.Contains(nomecol) Then
+            If CurrentTable.Columns.Contains(nomecol) Then
                 elfcheckgrid.Columns.Add(nomecol, nomecol)
                 elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).DataPropertyName = nomecol
                 elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).ReadOnly = True
                 elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).Visible = False
             End If
             nomecol = "DescL" + Trim(Str(ii))
-            If SelectedCalibrationTypeName.Columns.Contains(nomecol) Then
+            If CurrentTable.Columns.Contains(nomecol) Then
                 elfcheckgrid.Columns.Add(nomecol, nomecol)
                 elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).DataPropertyName = nomecol
                 elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).ReadOnly = True
@@ -164,7 +164,7 @@ Partial Public Class FrmELFSymbolsCheck
                 End If
             End If
             nomecol = "ASAPName"
-            If SelectedCalibrationTypeName.Columns.Contains(nomecol) Then
+            If CurrentTable.Columns.Contains(nomecol) Then
                 elfcheckgrid.Columns.Add(nomecol, nomecol)
                 elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).DataPropertyName = nomecol
                 elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).ReadOnly = True
@@ -172,7 +172,7 @@ Partial Public Class FrmELFSymbolsCheck
             End If
         Next ii
 
-        If SelectedCalibrationTypeName.Columns.Contains("UseMaxSize") Then
+        If CurrentTable.Columns.Contains("UseMaxSize") Then
             elfcheckgrid.Columns.Add("UseMaxSize", GetLangItem("frmELFSymbolsCheck", "CO_USEMAXSIZE", Nothing))
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).DataPropertyName = "UseMaxSize"
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).ReadOnly = True
@@ -181,7 +181,7 @@ Partial Public Class FrmELFSymbolsCheck
             ColPosition = ColPosition + 1
         End If
 
-        If SelectedCalibrationTypeName.Columns.Contains("IsArray") Then  'aggiunto per la gestione
+        If CurrentTable.Columns.Contains("IsArray") Then  'aggiunto per la gestione
             elfcheckgrid.Columns.Add("IsArray", "")
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).DataPropertyName = "IsArray"
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).ReadOnly = True
@@ -190,7 +190,7 @@ Partial Public Class FrmELFSymbolsCheck
             ColPosition = ColPosition + 1
         End If
 
-        If SelectedCalibrationTypeName.Columns.Contains("ELFVarType") Then  'aggiunto per la gestione
+        If CurrentTable.Columns.Contains("ELFVarType") Then  'aggiunto per la gestione
             elfcheckgrid.Columns.Add("ELFVarType", "")
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).DataPropertyName = "ELFVarType"
             elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).ReadOnly = True
@@ -388,7 +388,7 @@ TROVATO:
 
                 ' Commits the deletions so the deleted rows are removed from the table before
                 ' renumbering and re-sizing.
-                SelectedCalibrationTypeName.AcceptChanges()
+                CurrentTable.AcceptChanges()
 
                 If ShowTabAdrFieldInGrid Then
                     For index As Integer = 0 To CurrentTableGrid.Rows.Count - 1
@@ -399,16 +399,16 @@ TROVATO:
                             CurrentTableGrid.Rows(index).Cells("TabAdr").Value = index
                         End If
                     Next
-                    SelectedCalibrationTypeName.AcceptChanges()
+                    CurrentTable.AcceptChanges()
                 End If
 
                 aggiornaTassoVariazione(True)
 
                 ' The colour arrays are re-sized to the new row count, and zeroing them forces a
                 ' full repaint.
-                ReDim PreviousErrorArrayRowColored(SelectedCalibrationTypeName.Rows.Count - 1)
+                ReDim PreviousErrorArrayRowColored(CurrentTable.Rows.Count - 1)
 
-                ReDim PreviousErrorArrayRowColoredPrevState(SelectedCalibrationTypeName.Rows.Count - 1)
+                ReDim PreviousErrorArrayRowColoredPrevState(CurrentTable.Rows.Count - 1)
             End If
 
 
@@ -539,7 +539,7 @@ TROVATO:
 
     Sub SistemaAspettoArrayPortionScrollBarESize()
 
-        Select Case SelectedCalibrationTypeName.TableName
+        Select Case CurrentTable.TableName
             Case "CalibrationCurves", "CalibrationMaps", "CalibrationCuboids", "CalibrationSharedAxes", "CalibrationTypes"
 
                 ' For array-type tables, orange means the chosen portion covers fewer elements

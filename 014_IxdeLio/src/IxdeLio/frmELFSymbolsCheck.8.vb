@@ -17,7 +17,7 @@ Partial Public Class FrmELFSymbolsCheck
     Dim CBR() As Byte
 
     ''' <summary>
-    ''' Lets the user pick several ELF symbols and adds one record per symbol to TableInTraduzione.
+    ''' Lets the user pick several ELF symbols and adds one record per symbol to CurrentTable.
     ''' Each record's type and size are derived from the table name and the symbol.
     ''' </summary>
     Public Sub CaricaMulti()
@@ -57,6 +57,9 @@ ActualDeviceEdited, ActualPURText,
         lista.My_ShowStructuredVariablesAsArrays = ShowStructuredVariablesasArrays
 
         lista.My_MultiSelectFlag = True
+        lista.ELFSC2File = CurrentTable
+        lista.MinVarAddress = SelectedTableStartAddress
+        lista.MaxVarAddress = SelectedTableEndAddress
         lista.My_RecordsCount = 0
         ' Cleared before the dialog opens. If it is still Nothing afterwards, nothing is added.
         lista.My_Record = Nothing
@@ -194,7 +197,7 @@ ActualDeviceEdited, ActualPURText,
 
                 Dim StructuredVariables As Boolean
 
-                If TableInTraduzione.TableName = "Channels" Then
+                If CurrentTable.TableName = "Channels" Then
 
                     ' SE PER CASO LA VARIABILE HA UNA DIMENSIONE DI PIU' DI 1 BYTE
 
@@ -224,7 +227,7 @@ ActualDeviceEdited, ActualPURText,
 
                 Else
 
-                    Select Case TableInTraduzione.TableName
+                    Select Case CurrentTable.TableName
                         Case "CalibrationValues"
                             objectType = DirectCast(PURTypes.unknown_STATIC_STRUCTURE_PUR, Integer)
 
@@ -277,7 +280,7 @@ ActualDeviceEdited, ActualPURText,
                     ' navigate 2 levels and include pointers.
                     Dim MaxListLevel As Integer = 2
 
-                    Select Case TableInTraduzione.TableName
+                    Select Case CurrentTable.TableName
                         Case "Channels"
                             MaxListLevel = 8
                             includepuntatore = False
@@ -301,7 +304,7 @@ ActualDeviceEdited, ActualPURText,
                 ' found above and are flagged as structures. Channels and CalibrationValues never
                 ' are. With completearrays the symbol's full Size is kept.
                 If StructuredVariables And (Not completearrays) Then
-                    Select Case TableInTraduzione.TableName
+                    Select Case CurrentTable.TableName
 
                         Case "CalibrationValues", "Channels"
                             IsStructureVariable = False
@@ -318,7 +321,7 @@ ActualDeviceEdited, ActualPURText,
 
                 ' FullName fills every name argument. The return value overwrites nrOfRowsToReset
                 ' on each pass, so only the last record's result is kept.
-                nrOfRowsToReset = CaricaRecord(TableInTraduzione,
+                nrOfRowsToReset = CaricaRecord(CurrentTable,
                                                lista.My_Record(i)("FullName"),
                                                                             lista.My_Record(i)("Address"),
                                                                             lista.My_Record(i)("FullName"),
@@ -335,14 +338,14 @@ ActualDeviceEdited, ActualPURText,
 
             ' Marks the added rows as Unchanged, so later GetChanges calls do not report them as
             ' Added.
-            TableInTraduzione.AcceptChanges()
+            CurrentTable.AcceptChanges()
 
             Leggo_Dati_DaTabella(True)
 
             ' ReDim without Preserve clears both arrays and sizes them to one entry per table row.
             ' With no rows, this gives empty arrays.
-            ReDim Tx(TableInTraduzione.Rows.Count - 1)
-            ReDim CBR(TableInTraduzione.Rows.Count - 1)
+            ReDim Tx(CurrentTable.Rows.Count - 1)
+            ReDim CBR(CurrentTable.Rows.Count - 1)
 
             CurrentTableGrid.Enabled = True
             CurrentTableGrid.Visible = True
