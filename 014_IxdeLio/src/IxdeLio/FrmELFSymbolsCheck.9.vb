@@ -73,7 +73,7 @@ Partial Public Class FrmELFSymbolsCheck
             ListaComplessainVB6.Dock = DockStyle.Fill
             AggiornaUIDaDatabase(True)
             _changingSearchMode = False
-            GetToolTip().SetToolTip(NewName, GetLangItem("ToolTip", "REGULAREXPRESSION", Nothing))
+            ToolTip1.SetToolTip(NewName, GetLangItem("ToolTip", "REGULAREXPRESSION", Nothing))
         End If
     End Sub
     Private Sub SearchModePrefix_CheckedChanged(sender As Object, e As EventArgs) Handles SearchModePrefix.CheckedChanged
@@ -92,7 +92,7 @@ Partial Public Class FrmELFSymbolsCheck
             ListaComplessainVB6.Dock = DockStyle.Fill
             AggiornaUIDaDatabase(True)
             _changingSearchMode = False
-            GetToolTip().SetToolTip(NewName, GetLangItem("ToolTip", "PREFIX", Nothing))
+            ToolTip1.SetToolTip(NewName, GetLangItem("ToolTip", "PREFIX", Nothing))
         End If
     End Sub
 #End Region

@@ -45,7 +45,7 @@ Partial Public Class FrmELFSymbolsCheck
     Friend WithEvents BreakPoint2_CountPlusValue As DevComponents.DotNetBar.LabelX
     Friend WithEvents ValueCountResult As DevComponents.DotNetBar.LabelX
     Friend WithEvents NByteSingleValueMultiplier As DevComponents.DotNetBar.LabelX
-    Friend WithEvents SuperEqual As Label
+    Friend WithEvents SuperEqual As DevComponents.DotNetBar.LabelX
     Friend WithEvents SizeResult As DevComponents.DotNetBar.LabelX
     Friend WithEvents TypeLayout As TableLayoutPanel
     Friend WithEvents Label_Type As Label
@@ -56,6 +56,8 @@ Partial Public Class FrmELFSymbolsCheck
     Friend WithEvents TableLayoutPanel2 As TableLayoutPanel
     Friend WithEvents Label2 As Label
     Friend WithEvents GroupBox2 As GroupBox
+    Friend WithEvents multibyte As DevComponents.DotNetBar.LabelX
+    Friend WithEvents Label_Equispaced As Label
 
     ''' <summary>
     ''' Until assigned, the flags are False, the index is 0, and the lists and arrays are Nothing,

@@ -7,7 +7,7 @@ Partial Class frmELFSymbolsCheck
     'Non modificarla mediante l'editor del codice.
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
-        Me._components = New System.ComponentModel.Container()
+        Me.components = New System.ComponentModel.Container()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmELFSymbolsCheck))
         Me.NameSearchGroupBox = New System.Windows.Forms.GroupBox()
         Me.LayoutListe = New System.Windows.Forms.TableLayoutPanel()
@@ -77,7 +77,7 @@ Partial Class frmELFSymbolsCheck
         Me.EliminaErrori = New System.Windows.Forms.Button()
         Me.EliminaSelezionati = New System.Windows.Forms.Button()
         Me.Aggiungi = New System.Windows.Forms.Button()
-        Me.MyObjectsNavigator = New System.Windows.Forms.BindingNavigator(Me._components)
+        Me.MyObjectsNavigator = New System.Windows.Forms.BindingNavigator(Me.components)
         Me.BindingNavigatorCountItem = New System.Windows.Forms.ToolStripLabel()
         Me.BindingNavigatorMoveFirstItem = New System.Windows.Forms.ToolStripButton()
         Me.BindingNavigatorMovePreviousItem = New System.Windows.Forms.ToolStripButton()
@@ -90,11 +90,11 @@ Partial Class frmELFSymbolsCheck
         Me.BindingNavigatorAddNewItem = New System.Windows.Forms.ToolStripButton()
         Me.BindingNavigatorDeleteItem = New System.Windows.Forms.ToolStripButton()
         Me.SplitContainer1 = New System.Windows.Forms.SplitContainer()
-        SetToolTip3(New System.Windows.Forms.ToolTip(Me._components))
+        Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
         Me.TableLayoutPanel1 = New System.Windows.Forms.TableLayoutPanel()
         Me.TextBox1 = New System.Windows.Forms.TextBox()
         Me.Label3 = New System.Windows.Forms.Label()
-        SetCloseTimer(New System.Windows.Forms.Timer(Me._components))
+        Me.TimerChiusura = New System.Windows.Forms.Timer(Me.components)
         Me.NameSearchGroupBox.SuspendLayout()
         Me.LayoutListe.SuspendLayout()
         Me.ListsTabControl.SuspendLayout()
@@ -1162,11 +1162,11 @@ Partial Class frmELFSymbolsCheck
         '
         'ToolTip
         '
-        GetToolTip().AutomaticDelay = 100
-        GetToolTip().AutoPopDelay = 5000
-        GetToolTip().InitialDelay = 100
-        GetToolTip().ReshowDelay = 20
-        GetToolTip().ShowAlways = True
+        Me.ToolTip1.AutomaticDelay = 100
+        Me.ToolTip1.AutoPopDelay = 5000
+        Me.ToolTip1.InitialDelay = 100
+        Me.ToolTip1.ReshowDelay = 20
+        Me.ToolTip1.ShowAlways = True
         '
         'TableLayoutPanel1
         '
@@ -1211,8 +1211,8 @@ Partial Class frmELFSymbolsCheck
         '
         'CloseTimer
         '
-        GetCloseTimer().Enabled = True
-        GetCloseTimer().Interval = 250
+        Me.TimerChiusura.Enabled = True
+        Me.TimerChiusura.Interval = 250
         '
         'frmELFSymbolsCheck
         '
