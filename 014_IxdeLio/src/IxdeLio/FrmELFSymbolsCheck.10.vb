@@ -31,7 +31,7 @@ Partial Public Class FrmELFSymbolsCheck
 
         Dim type As Integer = CType(row("Type"), Integer)
 
-        Select Case TableAdapter.DataTable.TableName
+        Select Case CurrentTable.TableName
 
             Case "CalibrationSharedAxes"
 
@@ -130,7 +130,7 @@ Partial Public Class FrmELFSymbolsCheck
 
         End Select
 
-        Select Case TableAdapter.DataTable.TableName
+        Select Case CurrentTable.TableName
 
             Case "CalibrationSharedAxes"
 
@@ -264,7 +264,7 @@ Partial Public Class FrmELFSymbolsCheck
 
     Private Sub TYPES_LIST_SelectedIndexChanged(sender As Object, e As EventArgs) Handles TYPES_LIST.SelectedIndexChanged
 
-        If TableAdapter.DataTable.TableName = "Channels" Then
+        If CurrentTable.TableName = "Channels" Then
 
             Return
 
@@ -298,7 +298,7 @@ Partial Public Class FrmELFSymbolsCheck
 
     Private Sub BreakPoint1_Count_ValueChanged(sender As Object, e As EventArgs) Handles BreakPoint1_Count.ValueChanged
 
-        If TableAdapter.DataTable.TableName = "Channels" Then
+        If CurrentTable.TableName = "Channels" Then
 
             Return
 
@@ -326,7 +326,7 @@ Partial Public Class FrmELFSymbolsCheck
 
     Private Sub BreakPoint2_Count_ValueChanged(sender As Object, e As EventArgs) Handles BreakPoint2_Count.ValueChanged
 
-        If TableAdapter.DataTable.TableName = "Channels" Then
+        If CurrentTable.TableName = "Channels" Then
 
             Return
 
@@ -359,7 +359,7 @@ Partial Public Class FrmELFSymbolsCheck
 
     Private Sub EquiSpacedCheckBox_CheckedChanged(sender As Object, e As EventArgs) Handles EquiSpacedCheckBox.CheckedChanged
 
-        If TableAdapter.DataTable.TableName = "Channels" Then
+        If CurrentTable.TableName = "Channels" Then
 
             Return
 

@@ -80,23 +80,23 @@ Partial Public Class FrmELFSymbolsCheck
         Dim Dc_ListaBruta As DataColumn
         Using TAB_ListaBruta As New DataTable("ListaBruta")
             With TAB_ListaBruta
-                Dc_ListaBruta = AggiungiCampo("Used", ENUM_TYPECODE.String_, Nothing)
+                Dc_ListaBruta = AggiungiCampo("Used", TyDataColumn.StringType, Nothing)
                 Dc_ListaBruta.Caption = GetLangItem("frmELFSymbolsCheck", "TXT112", Nothing)
                 .Columns.Add(Dc_ListaBruta)
 
-                Dc_ListaBruta = AggiungiCampo("FactoryName", ENUM_TYPECODE.String_, Nothing)
+                Dc_ListaBruta = AggiungiCampo("FactoryName", TyDataColumn.StringType, Nothing)
                 Dc_ListaBruta.Caption = GetLangItem("frmELFSymbolsCheck", "TXT100", Nothing)
                 .Columns.Add(Dc_ListaBruta)
 
-                Dc_ListaBruta = AggiungiCampo("Address", ENUM_TYPECODE.String_, Nothing)
+                Dc_ListaBruta = AggiungiCampo("Address", TyDataColumn.StringType, Nothing)
                 Dc_ListaBruta.Caption = GetLangItem("frmELFSymbolsCheck", "TXT101", Nothing)
                 .Columns.Add(Dc_ListaBruta)
 
-                Dc_ListaBruta = AggiungiCampo("NByte", ENUM_TYPECODE.Byte_, Nothing)
+                Dc_ListaBruta = AggiungiCampo("NByte", TyDataColumn.ByteType, Nothing)
                 Dc_ListaBruta.Caption = GetLangItem("frmELFSymbolsCheck", "TXT102", Nothing)
                 .Columns.Add(Dc_ListaBruta)
 
-                Dc_ListaBruta = AggiungiCampo("ELFVarType", ENUM_TYPECODE.String_, Nothing)
+                Dc_ListaBruta = AggiungiCampo("ELFVarType", TyDataColumn.StringType, Nothing)
                 Dc_ListaBruta.Caption = GetLangItem("frmELFSymbolsCheck", "TXT103", Nothing)
                 .Columns.Add(Dc_ListaBruta)
 
@@ -106,7 +106,7 @@ Partial Public Class FrmELFSymbolsCheck
 
                         ' Only symbols whose address lies within ElfAddressMin and ElfAddressMax,
                         ' both ends included, are considered.
-                        If ElfClassObject.ListaVariabiliElfOriginale(cont).DaDll.Address >= ElfTools.ElfModule.ElfAddressMin And ElfClassObject.ListaVariabiliElfOriginale(cont).DaDll.Address <= ElfTools.ElfModule.ElfAddressMax Then
+                        If ElfClassObject.ListaVariabiliElfOriginale(cont).DaDll.Address >= SelectedTableStartAddress And ElfClassObject.ListaVariabiliElfOriginale(cont).DaDll.Address <= SelectedTableEndAddress Then
 
                             If ElfClassObject.ListaVariabiliElfOriginale(cont).DaDll.Name Like TESTO Then
 
@@ -159,11 +159,11 @@ Partial Public Class FrmELFSymbolsCheck
             Dim FiltroListaBruta As String = ""
             ' The variables table's current view filter is appended, so a symbol counts as used
             ' only if it matches a row under that filter.
-            If ElfTools.ElfModule.TabellaVariabili.DefaultView.RowFilter <> "" Then FiltroListaBruta = " AND " & ElfTools.ElfModule.TabellaVariabili.DefaultView.RowFilter
+            If CurrentTable.DefaultView.RowFilter <> "" Then FiltroListaBruta = " AND " & CurrentTable.DefaultView.RowFilter
 
             ' Doubling single quotes keeps a name from ending the string early in the Select
             ' expression, so a'b is searched as 'a''b'.
-            Dim FindGpRow() As DataRow = ElfTools.ElfModule.TabellaVariabili.Select("FactoryName = '" & CStr(DS_ListaBruta.Tables("ListaBruta").Rows(M)("FactoryName")).Replace("'", "''") & "'" & FiltroListaBruta)
+            Dim FindGpRow() As DataRow = CurrentTable.Select("FactoryName = '" & CStr(DS_ListaBruta.Tables("ListaBruta").Rows(M)("FactoryName")).Replace("'", "''") & "'" & FiltroListaBruta)
             If FindGpRow.Length > 0 Then
                 DS_ListaBruta.Tables("ListaBruta").Rows(M)("Used") = "X"
                 LastUSEDData = M

@@ -61,9 +61,9 @@ Partial Public Class FrmELFSymbolsCheck
                 If Prefisso <> "" Then
                     Dim i As Integer
                     For i = 0 To UBound(ElfClassObject.ListaVariabiliElfOriginale)
-                        ' Only symbols whose address lies between IndirizzoMinimo and
-                        ' IndirizzoMassimo, inclusive, are listed.
-                        If CLng(ElfClassObject.ListaVariabiliElfOriginale(i).DaDll.Address) >= IndirizzoMinimo And CLng(ElfClassObject.ListaVariabiliElfOriginale(i).DaDll.Address) <= IndirizzoMassimo Then
+                        ' Only symbols whose address lies between SelectedTableStartAddress and
+                        ' SelectedTableEndAddress, inclusive, are listed.
+                        If CLng(ElfClassObject.ListaVariabiliElfOriginale(i).DaDll.Address) >= SelectedTableStartAddress And CLng(ElfClassObject.ListaVariabiliElfOriginale(i).DaDll.Address) <= SelectedTableEndAddress Then
                             ' InStr returning 1 means the name starts with the prefix.
                             If InStr(ElfClassObject.ListaVariabiliElfOriginale(i).DaDll.Name, Prefisso) = 1 Then
                                 ' An exact name match discards the partial matches collected so
@@ -253,7 +253,7 @@ Partial Public Class FrmELFSymbolsCheck
 
                     Dim i As Integer
                     For i = 0 To ElfClassObject.ListaVariabiliElfOriginaleCompatta.Length - 1
-                        If CLng(ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Address) >= IndirizzoMinimo And CLng(ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Address) <= IndirizzoMassimo Then
+                        If CLng(ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Address) >= SelectedTableStartAddress And CLng(ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Address) <= SelectedTableEndAddress Then
                             If ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Name.StartsWith(Prefisso) Then
                                 figliotrovato.Originale.DaDll.Address = ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Address
                                 figliotrovato.Originale.DaDll.Name = ElfClassObject.ListaVariabiliElfOriginaleCompatta(i).oggettobase.DaDll.Name
