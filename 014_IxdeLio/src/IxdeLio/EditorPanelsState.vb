@@ -117,6 +117,9 @@ Partial Class frmDeviceEditor
     Private ChannelsHaveASAPName As Boolean
     Private Select_TabPage_0_Signal As Boolean
     Private version_exteneddevicedatabase As CalneZa.VersionModule.MyVersion
+    Private NOREAD_DB, IsRebuilding, UserClick, bIgnora_LoadProject_RaiseEvent, GRUPPO_AFFERENTE_MSGBOX, FromHandlerNotOking As Boolean
+    Private MustSetELFKernelFlag, MustSetKernelFlag As Boolean
+    Private g_VISIBILITY_FORCED_MODE As Boolean
     Private IsElfOriented As Boolean
     Private LockEvents As Boolean
     Private UseElf As Boolean

@@ -225,25 +225,25 @@ Partial Friend Class frmDeviceEditor
         ' TextChanged and SelectedIndexChanged run the same update, so both typing and picking
         ' from the list take effect.
         Call UpdateKernelBitRate()
-        Call RefreshPartialForm()
+        Call MakeSaveButtonsAvailable(False)
     End Sub
     Private Sub BitRateKer_SelectedIndexChanged( _
         ByVal [e] As System.Object, ByVal [m] As System.EventArgs _
          ) Handles BitRateKer.SelectedIndexChanged
         Call UpdateKernelBitRate()
-        Call RefreshPartialForm()
+        Call MakeSaveButtonsAvailable(False)
     End Sub
     Private Sub BitRateApp_TextChanged( _
         ByVal [e] As System.Object, ByVal [m] As System.EventArgs _
          ) Handles BitRateApp.TextChanged
         Call UpdateApplicationBitRate()
-        Call RefreshPartialForm()
+        Call MakeSaveButtonsAvailable(False)
     End Sub
     Private Sub BitRateApp_SelectedIndexChanged( _
         ByVal [e] As System.Object, ByVal [m] As System.EventArgs _
          ) Handles BitRateApp.SelectedIndexChanged
         Call UpdateApplicationBitRate()
-        Call RefreshPartialForm()
+        Call MakeSaveButtonsAvailable(False)
     End Sub
 
 #End Region

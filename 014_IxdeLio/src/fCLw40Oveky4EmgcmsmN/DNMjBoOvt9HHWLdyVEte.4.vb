@@ -21,7 +21,7 @@ Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 
     Public Sub ValorizzaDatiELF()
-        If KernelSelfDescrizioneMandatorio Then
+        If SharedVars.extern_CheckELFDateEnable Then
 
             ELFDateBox.Visible = True
             ToolTip1.SetToolTip(ELFDateBox, "")
@@ -103,7 +103,7 @@ Partial Friend Class frmDeviceEditor
             ' The date is taken from ELFData only when the kernel self-description is mandatory
             ' and the column exists. Otherwise the file's last-modified time is used and the box
             ' stays empty.
-            If KernelSelfDescrizioneMandatorio And DeviceDataSet.Tables("ELFData").Columns.Contains("ELFDate") Then
+            If SharedVars.extern_CheckELFDateEnable And DeviceDataSet.Tables("ELFData").Columns.Contains("ELFDate") Then
                 Dim _ELFDate As String = DeviceDataSet.Tables("ELFData").Rows(0).Item("ELFDate")
                 ELFDateVar = GetDateFromSwedishString(_ELFDate)
                 If _ELFDate = "" Then
@@ -131,7 +131,7 @@ Partial Friend Class frmDeviceEditor
             ' _trovato is read after this call. When it is true the date box turns red, otherwise
             ' it stays white. If no date was recovered above, ELFDateVar is still the default
             ' DateTime here.
-            If Not ELFExists(GetElfFullPath(StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName")), ELFDateVar, _trovato, KernelSelfDescrizioneMandatorio) Then
+            If Not ELFExists(GetElfFullPath(StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName")), ELFDateVar, _trovato, SharedVars.extern_CheckELFDateEnable) Then
                 ' ... let's proper set the ELFName and ELFDate TextBoxes...
                 ExclusionsGroup.Visible = False
                 InclusionsGroup.Visible = False

@@ -162,7 +162,7 @@ Partial Friend Class frmDeviceEditor
         ' paths ask first and do nothing unless the answer is Yes.
         If DeviceSettingsList(DeviceKey).NewKernel = True Then
             If DeviceDataSet.Tables.Contains("PrgProgrammerHeader") Then
-                If GenericMessageDialog(HeaderDialogText, HeaderDialogTitle, ApplicationContainer, vbYesNo Or vbDefaultButton2, 7, Nothing) = vbYes Then
+                If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, vbYesNo Or vbDefaultButton2, 7, Nothing) = vbYes Then
                     DeviceDataSet.Tables.Remove("PrgProgrammerHeader")
                     CaricaDeviceSettings(LockEventsLocal)
                     RefreshKernelForm()
@@ -174,7 +174,7 @@ Partial Friend Class frmDeviceEditor
             End If
         Else
             If Not DeviceDataSet.Tables.Contains("PrgProgrammerHeader") Then
-                If GenericMessageDialog(HeaderDialogText, HeaderDialogTitle, ApplicationContainer, vbYesNo Or vbDefaultButton2, 6, Nothing) = vbYes Then
+                If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, vbYesNo Or vbDefaultButton2, 6, Nothing) = vbYes Then
                     Dim Table As New DataTable("PrgProgrammerHeader")
                     Dim ColumnName As DataColumn
                     ColumnName = New DataColumn("PhysicalLayer", Type.GetType("System.Byte"))

@@ -138,12 +138,12 @@ Namespace fCLw40Oveky4EmgcmsmN
             ' Both flags are cleared first, so every early exit leaves them False.
             MustSetELFKernelFlag = False
             MustSetKernelFlag = False
-            If Not ELFAvailable Then Exit Sub
+            If Not ElfCaricato Then Exit Sub
             Dim d As DateTime
             Dim ELFFileInexistentOrNotReadable0 As Boolean
             Dim sFileELF_Kernel As String
             sFileELF_Kernel = GetELFName(d)
-            If CalneZa.BriraLix.ELFExists(sFileELF_Kernel, d, ELFFileInexistentOrNotReadable0, ECT_APPLICATIONPATH) Then
+            If CalneZa.BriraLix.ELFExists(sFileELF_Kernel, d, ELFFileInexistentOrNotReadable0, SharedVars.extern_CheckELFDateEnable) Then
                 ' A positive difference means the file on disk is newer than the date returned by
                 ' GetELFName.
                 If DateDiff(DateInterval.Second, d, FileDateTime(sFileELF_Kernel)) > 0 Then MustSetELFKernelFlag = True
@@ -175,7 +175,7 @@ Namespace fCLw40Oveky4EmgcmsmN
             Visible = False
             With New CompareScriptsForm(CompareAnscript.ASAP2)
                 .SetCloseCallback(AddressOf RestoreAfterCompare)
-                .ShowDialog(MAIN_MDI)
+                .ShowDialog(Me)
             End With
         End Sub
 
@@ -184,7 +184,7 @@ Namespace fCLw40Oveky4EmgcmsmN
             Visible = False
             With New CompareScriptsForm(CompareAnscript.HTML)
                 .SetCloseCallback(AddressOf RestoreAfterCompare)
-                .ShowDialog(MAIN_MDI)
+                .ShowDialog(Me)
             End With
         End Sub
 #End Region
@@ -207,7 +207,7 @@ Namespace fCLw40Oveky4EmgcmsmN
             ' A deactivation while the form is disabled, such as during a script comparison, is
             ' ignored.
             If Not Enabled Then Exit Sub
-            If My.Application.OpenForms.Count = 2 Then
+            If Application.OpenForms.Count = 2 Then
                 If CTSP_Running Then
                     ' The previous value is kept so that a failing Close can restore both flags.
                     Dim q As Boolean = NOREAD_DB
@@ -317,7 +317,7 @@ Namespace fCLw40Oveky4EmgcmsmN
 #Region "DEBUG"
 
         Private Sub TestButton_Click(ByVal e As Object, ByVal m As EventArgs) Handles TestButton.Click
-            MessageBox.Show(Platform)
+            MessageBox.Show(Environment.OSVersion.Platform.ToString())
         End Sub
 
 #Region "RemoveRowButton"

@@ -53,6 +53,23 @@ Partial Friend Class frmDeviceEditor
         Return devicesFolder & "\ELF\" & elfName & ".ELF"
     End Function
 
+    ''' <summary>An ELF date as the device file keeps it (ELFData.ELFDate: year-month-day hours:minutes:seconds).</summary>
+    Public Function DataFormattata(ByVal d As Date) As String
+        Return d.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
+    End Function
+
+    Public Function GetDateFromSwedishString(ByVal s As String) As Date
+        Dim d As Date
+        Date.TryParseExact(s, "yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d)
+        Return d
+    End Function
+
+    ''' <summary>The device's ELF file, and in d the date the device keeps for it.</summary>
+    Public Function GetELFName(ByRef d As Date) As String
+        d = GetDateFromSwedishString(CalneZa.StringModule.StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFDate"))
+        Return GetElfFullPath(CalneZa.StringModule.StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName"))
+    End Function
+
     ''' <summary>The version of the device file's database layout, from row 0 of its Version table.</summary>
     Public Sub GetExtendedDeviceDatabaseVersion(ByRef version As CalneZa.VersionModule.MyVersion)
         Dim row As DataRow = DeviceDataSet.Tables("Version").Rows(0)

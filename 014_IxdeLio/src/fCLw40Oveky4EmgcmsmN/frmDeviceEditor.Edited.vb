@@ -19,5 +19,11 @@ Partial Friend Class frmDeviceEditor
         validaIstantaneo.Enabled = pending AndAlso Not locked
     End Sub
 
+    ''' <summary>The window's and the panels' handlers run (True) or stand still while the code fills the controls.</summary>
+    Public Sub SetEventsEnabled(ByVal enabled As Boolean)
+        EventiAbilitati = enabled
+        CommonModule1.vLockSuMod = Not enabled
+    End Sub
+
 End Class
 End Namespace
