@@ -108,7 +108,6 @@ Partial Class frmDeviceEditor
     Friend ExpertModeActive As Boolean
     Private FeatureAddNewItem As Boolean
     Private FixedInternalNameModified As Boolean
-    Private form_already_loaded As Boolean
     Private FontScale As Single
     Private BASE_24X24, BASE_BUTTONS, BASE_24X24B, BASE_32X32B As Single
     Private Dat_calcolated2(6, 100) As Boolean
@@ -121,7 +120,6 @@ Partial Class frmDeviceEditor
     Private MustSetELFKernelFlag, MustSetKernelFlag As Boolean
     Private g_VISIBILITY_FORCED_MODE As Boolean
     Private IsElfOriented As Boolean
-    Private LockEvents As Boolean
     Private UseElf As Boolean
 End Class
 End Namespace

@@ -18,8 +18,8 @@ Partial Friend Class frmDeviceEditor
 
 #Region "Protocol Type handlers"
     Private Sub ProtocolTypeBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ProtocolTypeBox.TextChanged
-        ' Handlers act only while LockEvents is True. Otherwise they return at once.
-        If LockEvents = False Then Exit Sub
+        ' Handlers act only once the window has loaded (ApplicationReady). Otherwise they return at once.
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         If ValTollerante_EsaDecSeparatori(CStr(DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("PhysicalLayer"))) <> ValTollerante_EsaDecSeparatori((Me.ProtocolTypeBox.Text)) Then
             Me.ProtocolTypeBox.ForeColor = Color.Blue
@@ -38,12 +38,12 @@ Partial Friend Class frmDeviceEditor
         End Try
     End Sub
     Private Sub ProtocolTypeBox_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles ProtocolTypeBox.LostFocus
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         ProtocolTypeBox_LostFocus()
     End Sub
     Private Sub ProtocolTypeBox_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles ProtocolTypeBox.KeyDown
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         If e.KeyCode = Keys.Enter Then ProtocolTypeBox_LostFocus()
     End Sub
@@ -65,7 +65,7 @@ Partial Friend Class frmDeviceEditor
         ProtocolTypeBox.Text = CStr(DeviceSettingsList(DeviceKey).ProtocolType)
     End Sub
     Private Sub FrameDelayBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles FrameDelayBox.TextChanged
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         If ValTollerante_EsaDecSeparatori(CStr(DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("FrameDelay"))) <> ValTollerante_EsaDecSeparatori((Me.FrameDelayBox.Text)) Then
             Me.FrameDelayBox.ForeColor = Color.Blue
@@ -83,12 +83,12 @@ Partial Friend Class frmDeviceEditor
         End Try
     End Sub
     Private Sub FrameDelayBox_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles FrameDelayBox.LostFocus
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         FrameDelayBox_LostFocus()
     End Sub
     Private Sub FrameDelayBox_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles FrameDelayBox.KeyDown
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         If e.KeyCode = Keys.Enter Then FrameDelayBox_LostFocus()
     End Sub
@@ -106,7 +106,7 @@ Partial Friend Class frmDeviceEditor
         FrameDelayBox.Text = CStr(DeviceSettingsList(DeviceKey).FrameDelay)
     End Sub
     Private Sub EcuInfoBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles EcuInfoBox.TextChanged
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         If CStr(DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("EcuInfo")) <> EcuInfoBox.Text Then
             EcuInfoBox.ForeColor = Color.Blue
@@ -124,12 +124,12 @@ Partial Friend Class frmDeviceEditor
         End If
     End Sub
     Private Sub EcuInfoBox_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles EcuInfoBox.LostFocus
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         EcuInfoBox_LostFocus()
     End Sub
     Private Sub EcuInfoBox_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles EcuInfoBox.KeyDown
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         If e.KeyCode = Keys.Enter Then EcuInfoBox_LostFocus()
     End Sub
@@ -154,7 +154,7 @@ Partial Friend Class frmDeviceEditor
 #End Region
 
     Private Sub AddHeaderToDataset_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles onk.Click
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         Dim LockEventsLocal As Boolean
 
@@ -261,11 +261,11 @@ Partial Friend Class frmDeviceEditor
     End Sub
 
     Private Sub CanIDBaseToEcu_App_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         ValidateCanIDApp(True)
-        ValidateCanIDPC(True)
-        UpdateXmlInfo()
+        TextChanged_App(True)
+        Formattazione()
     End Sub
     ''' <summary>
     ''' Marks CanIDBaseToEcu_App blue when it differs from the header line, and red when it is
@@ -278,7 +278,7 @@ Partial Friend Class frmDeviceEditor
         Dim Completo As Boolean
 
 
-        Select Case LineSelector.GetLine_App(DeviceDataSet)
+        Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_App(DeviceDataSet)
 
             Case "CAN", "ETHERNET"
 
@@ -363,18 +363,18 @@ Partial Friend Class frmDeviceEditor
         End Select
 
         ' Passing False lets a caller run several checks and update the XML info once itself.
-        If finale Then UpdateXmlInfo()
+        If finale Then Formattazione()
 
     End Sub
     Private Sub CanIDBaseToEcu_App_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
-        CanIDBaseToEcuApplicationLostFocus()
+        Showing()
     End Sub
     Private Sub CanIDBaseToEcu_App_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
-        If e.KeyCode = Keys.Enter Then CanIDBaseToEcuApplicationLostFocus()
+        If e.KeyCode = Keys.Enter Then Showing()
     End Sub
 
 

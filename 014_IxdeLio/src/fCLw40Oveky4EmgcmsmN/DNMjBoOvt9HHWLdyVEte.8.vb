@@ -43,7 +43,7 @@ Namespace fCLw40Oveky4EmgcmsmN
                             Dim nNumberOfBitsEcuAddress As Integer = 11
                             If DeviceSettingsList(DeviceKey).Kernel_Extended_CAN_Id_Flag Then nNumberOfBitsEcuAddress = 29
                             If j Then
-                                Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_Kernel(ds5)
+                                Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_Kernel(DeviceDataSet)
                                     Case "CAN"
                                         ' With 29-bit IDs any extracted value is accepted here.
                                         ' Only the 11-bit case limits it to 0..65535.

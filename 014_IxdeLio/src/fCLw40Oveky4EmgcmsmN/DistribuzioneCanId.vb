@@ -57,7 +57,7 @@ Partial Friend Class frmDeviceEditor
     ''' Leave handlers use White to decide whether to save.
     ''' </summary>
     Private Sub CanIDBaseToEcu_Kernel_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
-        If form_already_loaded Then
+        If StartupModule.ApplicationReady Then
 
             Dim valoreInRegistroInesadecimale As Double
             valoreInRegistroInesadecimale = ValTollerante_EsaDecSeparatori(CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT2), False)
@@ -133,9 +133,9 @@ Partial Friend Class frmDeviceEditor
 
 
     Private Sub CanIDBaseToEcu_Kernel_Leave(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
-        ' Leave and Return are ignored until form_already_loaded is set, so nothing reaches the
+        ' Leave and Return are ignored until the window has loaded (ApplicationReady), so nothing reaches the
         ' repository before then.
-        If Not form_already_loaded Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
         ' Commits the kernel ECU-direction box (CanIDBaseToEcu_Kernel) to
@@ -144,7 +144,7 @@ Partial Friend Class frmDeviceEditor
     End Sub
 
     Private Sub CanIDBaseToEcu_Kernel_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs)
-        If Not form_already_loaded Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
         Dim Keycode As Short = eventArgs.KeyCode
@@ -219,7 +219,7 @@ Partial Friend Class frmDeviceEditor
 
     Private Sub CanIDBaseToPC_Kernel_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
 
-        If form_already_loaded Then
+        If StartupModule.ApplicationReady Then
 
             Dim valoreInRegistroInesadecimale As Double
             valoreInRegistroInesadecimale = ValTollerante_EsaDecSeparatori(CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT4), False)
@@ -286,7 +286,7 @@ Partial Friend Class frmDeviceEditor
 
 
     Private Sub CanIDBaseToPC_Kernel_Leave(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
-        If Not form_already_loaded Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
         ' Commits the kernel service-tool box to AskId_Kernel_ServiceToolIndex.
@@ -294,7 +294,7 @@ Partial Friend Class frmDeviceEditor
     End Sub
 
     Private Sub CanIDBaseToPC_Kernel_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs)
-        If Not form_already_loaded Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
         Dim Keycode As Short = eventArgs.KeyCode
@@ -338,7 +338,7 @@ Partial Friend Class frmDeviceEditor
 
 
     Private Sub CanIDBaseToPC_App_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
-        If Not form_already_loaded Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
         TextChanged_App(True)
@@ -476,7 +476,7 @@ Partial Friend Class frmDeviceEditor
 
 
     Private Sub CanIDBaseToPC_App_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs)
-        If Not form_already_loaded Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
         Dim Keycode As Short = eventArgs.KeyCode
@@ -487,7 +487,7 @@ Partial Friend Class frmDeviceEditor
 
 
     Private Sub CanIDBaseToPC_App_Leave(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
-        If Not form_already_loaded Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
         CanIdAppUpdate()

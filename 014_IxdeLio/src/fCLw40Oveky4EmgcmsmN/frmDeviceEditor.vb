@@ -801,6 +801,7 @@ Partial Friend Class frmDeviceEditor
         ' box during load does not run its CheckedChanged handler. The same ordering applies to
         ' TranslationDisabled.
         AddHandler AutomaticValidationIsEnabled.CheckedChanged, AddressOf AutomaticValidationIsEnabled_CheckedChanged
+        SetCanIdEventHandlers(True)
         StartupModule.ApplicationReady = True
         WriteLog("caricamento - fine form load", False)
     End Sub
