@@ -22,5 +22,27 @@ Partial Module CommonModule1
         Return IsSize AndAlso IsInt(valore) AndAlso Val(valore) > 0
     End Function
 
+    ''' <summary>A double click on an address or value box turns its number between hex (0x...) and decimal.</summary>
+    Public featureConf As Boolean = True
+
+    ''' <summary>The bounds a number is taken within by EBC_003_StrToDec (its callers set them first).</summary>
+    Public UInt32min As Long
+    Public UInt32Max As Long = UInteger.MaxValue
+
+    ''' <summary>A number between its notations: an 0x hex number in decimal, a decimal one in hex; other text as it is.</summary>
+    Public Function ECT_150_EsaDec(ByVal owner As Control, ByVal testo As String, ByVal indirizzo As Boolean, ByVal maiuscolo As Boolean) As String
+        If ValidEsa0x(testo) Then Return CStr(ValEsa(testo))
+        If IsInt(testo) AndAlso Val(testo) >= 0 Then Return "0x" & If(maiuscolo, Hex(CULng(Val(testo))), LCase(Hex(CULng(Val(testo)))))
+        Return testo
+    End Function
+
+    ''' <summary>A number (hex or decimal) in decimal, when it lies within UInt32min..UInt32Max; other text as it is.</summary>
+    Public Function EBC_003_StrToDec(ByVal owner As Control, ByVal testo As String) As String
+        Dim errore As Boolean
+        Dim valore As Double = ValTollerante_EsaDecSeparatori(testo, errore)
+        If errore OrElse testo = "" OrElse valore < UInt32min OrElse valore > UInt32Max Then Return testo
+        Return CStr(CLng(valore))
+    End Function
+
 End Module
 End Namespace

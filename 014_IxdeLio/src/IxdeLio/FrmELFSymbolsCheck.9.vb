@@ -38,7 +38,7 @@ Partial Public Class FrmELFSymbolsCheck
         For m As Integer = 0 To CurrentTable.Rows.Count - 1
             _lfn.Add(CStr(CurrentTable.Rows(m)("FactoryName")))
         Next
-        Carico_lingua_form(MdlLanguage.CurrentLanguage, MdlELF.LanguageDataSet, Me, "frmELFSymbolsCheck", True)
+        Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, "frmELFSymbolsCheck", True)
     End Sub
 
 #Region " Search "

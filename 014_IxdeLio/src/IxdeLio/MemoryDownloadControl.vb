@@ -186,12 +186,12 @@ Partial Public Class MemoryDownloadControl
 
         If AllowUserInteraction = False Then Exit Sub
 
-        ' Conversion happens only while AmbarHexAddress is set. Otherwise a double-click does
+        ' Conversion happens only while featureConf is set. Otherwise a double-click does
         ' nothing.
-        If AmbarHexAddress Then
+        If featureConf Then
             Valore = CType(sender, TextBox).Text
             AmbarHex = False
-            Valore = ConvertiNotazioneAddress(Me, Valore, True, True)
+            Valore = ECT_150_EsaDec(Me, Valore, True, True)
             ' Text is assigned only when the conversion changed it, so TextChanged, and with it
             ' the validation, runs only on a real change.
             If Valore <> CType(sender, TextBox).Text Then

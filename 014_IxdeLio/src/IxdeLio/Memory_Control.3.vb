@@ -215,7 +215,7 @@ Partial Public Class Memory_Control
         ' returns False, the row is marked changed and resynced, and its values are read back into
         ' the controls. This needs a current row, because .Row on a Nothing Current throws.
         If Not DefaultMemoryMapMode(CType(MemoryMapNavigator.BindingSource.Current, DataRowView).Row) Or Not DefaultMemoryMapCalibrationType(CType(MemoryMapNavigator.BindingSource.Current, DataRowView).Row) Or Not DefaultMemoryMapFlags(CType(MemoryMapNavigator.BindingSource.Current, DataRowView).Row) Then
-            ImpostaDBAggiornato(True)
+            SetChangedflag(True)
             ReSyncMemoryMap()
             LeggiValoriRecordMemoryMap()
         End If

@@ -399,7 +399,7 @@ Partial Public Class Memory_Control
 
         ' The one-element array receives the chosen path from ApriFile.
         Dim pathname(0) As String
-        Dim LastDir As String = sharedDataClass.Carica_Settaggi(sharedDevice, sharedDataClass.AlterDeviceEnum.EnumInternalApplicationGroup, DeviceEditorGroupName, "LoadExternalApplication", "Directory")
+        Dim LastDir As String = SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "LoadExternalApplication", "Directory")
         ' With no saved directory, browsing starts in the DEVICE folder under the data directory.
         If LastDir = "" Then LastDir = GET_Directory_Data_ECT("") & "\DEVICE\"
 
@@ -407,7 +407,7 @@ Partial Public Class Memory_Control
 
             ' The folder of the chosen file is saved only on a confirmed choice, so the next
             ' browse starts there.
-            sharedDataClass.Salva_Settaggi(sharedDevice, sharedDataClass.AlterDeviceEnum.EnumInternalApplicationGroup, DeviceEditorGroupName, "LoadExternalApplication", "Directory", GetPath(pathname(0)))
+            SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "LoadExternalApplication", "Directory", GetPath(pathname(0)))
             ' Setting Text raises TextChanged, which stores the name in the row and re-runs
             ' VerificaNomeFileEParametri.
             ExternalApplicationFileName.Text = pathname(0)

@@ -32,24 +32,24 @@ Partial Public Class FrmELFSymbolsCheck
 
         ' Settings are stored as text. Only a value that Val reads as 1 means True, and a missing
         ' entry defaults to 0.
-        completearrays = (Val(path_SharedData.Carica_Settaggi(path_devicemanagementinterface,
-                               ActualDeviceEdited, ActualPURText,
+        completearrays = (Val(SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+                               SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                                                           "ELFObjectList", "CompleteArrays", 0)) = 1)
-        ShowAllExistingItems = (Val(path_SharedData.Carica_Settaggi(path_devicemanagementinterface,
-                ActualDeviceEdited, ActualPURText,
+        ShowAllExistingItems = (Val(SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+                SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                                            "ELFObjectList", "ShowAllExistingItems", 0)) = 1)
-        showstaticvariables = (Val(path_SharedData.Carica_Settaggi(path_devicemanagementinterface,
-               ActualDeviceEdited, ActualPURText,
+        showstaticvariables = (Val(SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+               SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                                           "ELFObjectList", "StaticVariables", 0)) = 1)
-        ShowStructuredVariablesasArrays = (Val(path_SharedData.Carica_Settaggi(path_devicemanagementinterface,
-ActualDeviceEdited, ActualPURText,
+        ShowStructuredVariablesasArrays = (Val(SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                            "ELFObjectList", "StructuredVariables", 0)) = 1)
 
         ' Forced off whenever CheckDev() is False. Because the list's value is saved after the
         ' dialog, the stored setting is then written back as 0.
         If Not CheckDev() Then ShowStructuredVariablesasArrays = False
 
-        EvneZa.Carico_lingua_form(ActualLanguageCode, pathActualLanguageCode, lista, "frmListaOggettiELF", True)
+        EvneZa.Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, lista, "frmListaOggettiELF", True)
         lista.Text = GetLangItem("frmDeviceEditor", "LISTTITLE_SYMBOLS_COLLECTION", Nothing)
         lista.My_ShowAllExistingItems = ShowAllExistingItems
         lista.My_CompleteArrays = completearrays
@@ -124,10 +124,10 @@ ActualDeviceEdited, ActualPURText,
 
         Cursor.Current = Cursors.Default
 
-        ' Message display is switched with StdMsgEscl only while the modal list is open. The
+        ' Message display is switched with SharedVars.extern_DialogIsActive only while the modal list is open. The
         ' previous value is restored afterwards.
-        Dim b1 As Boolean = StdMsgEscl
-        StdMsgEscl = True
+        Dim b1 As Boolean = SharedVars.extern_DialogIsActive
+        SharedVars.extern_DialogIsActive = True
 
         ' The form is hidden while the list is shown modally and made visible again when it
         ' closes.
@@ -137,39 +137,39 @@ ActualDeviceEdited, ActualPURText,
 
         Me.Visible = True
 
-        StdMsgEscl = b1
+        SharedVars.extern_DialogIsActive = b1
 
         ' Options changed inside the list are saved as "1" or "0" after it closes, so they are
         ' reloaded next time.
-        path_SharedData.Salva_Settaggi(path_devicemanagementinterface,
-                               ActualDeviceEdited, ActualPURText,
+        SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+                               SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                                                           "ELFObjectList", "ShowAllExistingItems", CStr(BoolToInt01(lista.My_ShowAllExistingItems)), 0, False)
 
-        path_SharedData.Salva_Settaggi(path_devicemanagementinterface,
-               ActualDeviceEdited, ActualPURText,
+        SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+               SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                                           "ELFObjectList", "CompleteArrays", CStr(BoolToInt01(lista.My_CompleteArrays)), 0, False)
 
-        path_SharedData.Salva_Settaggi(path_devicemanagementinterface,
-               ActualDeviceEdited, ActualPURText,
+        SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+               SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                                           "ELFObjectList", "StaticVariables", CStr(BoolToInt01(lista.My_ShowStaticVariables)), 0, False)
 
-        path_SharedData.Salva_Settaggi(path_devicemanagementinterface,
-       ActualDeviceEdited, ActualPURText,
+        SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+       SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                                   "ELFObjectList", "StructuredVariables", CStr(BoolToInt01(lista.My_ShowStructuredVariablesAsArrays)), 0, False)
 
         ' Re-read after saving so that completearrays in the loop below reflects the choice made
         ' in the list dialog, not the value loaded before it opened.
-        completearrays = (Val(path_SharedData.Carica_Settaggi(path_devicemanagementinterface,
-                               ActualDeviceEdited, ActualPURText,
+        completearrays = (Val(SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+                               SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                                                           "ELFObjectList", "CompleteArrays", 0)) = 1)
-        ShowAllExistingItems = (Val(path_SharedData.Carica_Settaggi(path_devicemanagementinterface,
-                ActualDeviceEdited, ActualPURText,
+        ShowAllExistingItems = (Val(SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+                SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                                            "ELFObjectList", "ShowAllExistingItems", 0)) = 1)
-        showstaticvariables = (Val(path_SharedData.Carica_Settaggi(path_devicemanagementinterface,
-               ActualDeviceEdited, ActualPURText,
+        showstaticvariables = (Val(SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+               SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                                           "ELFObjectList", "StaticVariables", 0)) = 1)
-        ShowStructuredVariablesasArrays = (Val(path_SharedData.Carica_Settaggi(path_devicemanagementinterface,
-ActualDeviceEdited, ActualPURText,
+        ShowStructuredVariablesasArrays = (Val(SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                            "ELFObjectList", "StructuredVariables", 0)) = 1)
 
         Dim Risposta As Boolean
