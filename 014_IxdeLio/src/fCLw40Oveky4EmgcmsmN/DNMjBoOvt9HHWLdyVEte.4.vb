@@ -21,7 +21,7 @@ Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 
     Public Sub ValorizzaDatiELF()
-        If KernelSelfDescrizioneMandatorio Then
+        If SharedVars.extern_CheckELFDateEnable Then
 
             ELFDateBox.Visible = True
             ToolTip1.SetToolTip(ELFDateBox, "")
@@ -74,18 +74,18 @@ Partial Friend Class frmDeviceEditor
 
         Else
             'Rimozione del Tab
-            DescrizioneDiTabCan.Text = TabCanTypeList(CurrentSpecificSourceTabCanIndex).SourceIDValue
-            TitoloModificaDes(TabCanTypeList(CurrentSpecificSourceTabCanIndex).SourceIDValue)
+            DescrizioneDiTabCan.Text = DeviceSettingsList(DeviceKey).SourceIDValue
+            TitoloModificaDes(DeviceSettingsList(DeviceKey).SourceIDValue)
 
             ' The description is written and the configuration flagged as changed only when the
             ' value actually differs, so a plain refresh leaves Tabmodificato alone. Messaggio
             ' collects the name of each changed item.
-            If CStr(DeviceDataSet.Tables("TabCan").Rows(0).Item("Descrizione")) <> TabCanTypeList(CurrentSpecificSourceTabCanIndex).SourceIDValue Then
-                DeviceDataSet.Tables("TabCan").Rows(0).Item("Descrizione") = TabCanTypeList(CurrentSpecificSourceTabCanIndex).SourceIDValue
+            If CStr(DeviceDataSet.Tables("TabCan").Rows(0).Item("Descrizione")) <> DeviceSettingsList(DeviceKey).SourceIDValue Then
+                DeviceDataSet.Tables("TabCan").Rows(0).Item("Descrizione") = DeviceSettingsList(DeviceKey).SourceIDValue
 
-                MetteQuiLeProceduredaFareTabModificato(True)
-                Tabmodificato = True
-                Messaggio &= vbCrLf & "TabCan Descrizione"
+                AziendaDeviceModified(True)
+                FixedInternalNameModified = True
+                DataModification &= vbCrLf & "TabCan Descrizione"
             End If
 
 
@@ -103,7 +103,7 @@ Partial Friend Class frmDeviceEditor
             ' The date is taken from ELFData only when the kernel self-description is mandatory
             ' and the column exists. Otherwise the file's last-modified time is used and the box
             ' stays empty.
-            If KernelSelfDescrizioneMandatorio And DeviceDataSet.Tables("ELFData").Columns.Contains("ELFDate") Then
+            If SharedVars.extern_CheckELFDateEnable And DeviceDataSet.Tables("ELFData").Columns.Contains("ELFDate") Then
                 Dim _ELFDate As String = DeviceDataSet.Tables("ELFData").Rows(0).Item("ELFDate")
                 ELFDateVar = GetDateFromSwedishString(_ELFDate)
                 If _ELFDate = "" Then
@@ -131,7 +131,7 @@ Partial Friend Class frmDeviceEditor
             ' _trovato is read after this call. When it is true the date box turns red, otherwise
             ' it stays white. If no date was recovered above, ELFDateVar is still the default
             ' DateTime here.
-            If Not ELFExists(GetElfFullPath(StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName")), ELFDateVar, _trovato, KernelSelfDescrizioneMandatorio) Then
+            If Not ELFExists(GetElfFullPath(StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName")), ELFDateVar, _trovato, SharedVars.extern_CheckELFDateEnable) Then
                 ' ... let's proper set the ELFName and ELFDate TextBoxes...
                 ExclusionsGroup.Visible = False
                 InclusionsGroup.Visible = False
@@ -259,7 +259,7 @@ Partial Friend Class frmDeviceEditor
         ' disabled leave ELFData and the modified flag untouched.
         If EventiAbilitati Then
             DeviceDataSet.Tables("ELFData").Rows(0).Item("AutomaticValidation") = AutomaticValidationIsRequiredByUser.Checked
-            MetteQuiLeProceduredaFareTabModificato(True)
+            AziendaDeviceModified(True)
 
             ' After a Change of status of the ELFData, a validation is done (just doing it, since it is done only if a ChannelsNavigator.Enabled / VirtualChannelsNavigator.Enabled)
             ValidazioneAutomatica()
@@ -324,9 +324,9 @@ Partial Friend Class frmDeviceEditor
         ' The Data from the GUI (graphical user interface) is redrawn 
         ' ... in order to update the .Elf 'Date' if it has changed
         ' This is done bring the tabs to an Unloaded state ...
-        CurrentContextSensitiveELF.MyElfoLetto = False
+        ElfClassObject.MyElfoLetto = False
         ' ... and the 'Data' is actually recreated/redrawn at a next Navigation to the tab 
-        CurrentContextSensitiveELF.ElfIsLoaded = False
+        ElfClassObject.ElfIsLoaded = False
 
         ValidazioneDellaElf_Just_Load_it()
 
@@ -343,13 +343,13 @@ Partial Friend Class frmDeviceEditor
         Dim _ElfDate As DateTime
         Dim _ElfFileName As String = GetSourceId_for_ProjectName_for_Versione(_ElfDate)
 
-        If Not CurrentContextSensitiveELF Is Nothing Then
-            CurrentContextSensitiveELF.Dispose()
-            CurrentContextSensitiveELF = Nothing
+        If Not ElfClassObject Is Nothing Then
+            ElfClassObject.Dispose()
+            ElfClassObject = Nothing
         End If
         ' The previous ElfClass is disposed first, so only one instance is held in
-        ' CurrentContextSensitiveELF.
-        CurrentContextSensitiveELF = New IxdeLio.ElfClass
+        ' ElfClassObject.
+        ElfClassObject = New IxdeLio.ElfClass
         OpenElf_DialogConfirmation(_ElfFileName, False, False, "", True, True)
 
     End Sub
@@ -401,7 +401,7 @@ Partial Friend Class frmDeviceEditor
         ' is discarded from the box.
         KernelIdBox.BackColor = Color.White
         KernelIdBox.ForeColor = Color.Black
-        KernelIdBox.Text = TabCanTypeList(CurrentSpecificSourceTabCanIndex).KernelID
+        KernelIdBox.Text = DeviceSettingsList(DeviceKey).KernelID
         EnablePrgKernelSave()
     End Sub
 End Class
