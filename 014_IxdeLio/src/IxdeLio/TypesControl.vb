@@ -15,7 +15,7 @@ Public Class TypesControl
     Public Sub New()
         InitializeComponent()
 
-        InizializzaControllo(Me)
+        ImpostaControllo(Me)
         EvneZa.Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, "frmDeviceEditor", True)
         TypesNavigator.Visible = True ' non cancellare
         ' These toolbar texts are set after the form language is loaded, so these translations are
@@ -109,7 +109,7 @@ Public Class TypesControl
             Next
         Next
 
-        SetModified(True)
+        SetChangedflag(True)
         Tabella_WorkingIndex_Aggiorna()
         ' CurrentCalibrationTypeID is cleared after the rename, before the header is refreshed.
         CurrentCalibrationTypeID = ""
@@ -121,10 +121,10 @@ Public Class TypesControl
     Private Sub AggiungiNuovoDescrittore_Click(sender As Object, e As EventArgs) Handles AggiungiNuovoDescrittore.Click
         ' The device list is locked while adding, then set back to its previous state rather than
         ' forced on.
-        Dim w As Boolean = My.Forms.FrmDeviceList.Enabled
-        My.Forms.FrmDeviceList.Enabled = False
+        Dim w As Boolean = frmDeviceEditor.Enabled
+        frmDeviceEditor.Enabled = False
         AddDescriptor(False)
-        My.Forms.FrmDeviceList.Enabled = w
+        frmDeviceEditor.Enabled = w
     End Sub
 
     Private Sub TYPE_CATEGORY_TextChanged(sender As Object, e As EventArgs) Handles TYPE_CATEGORY.TextChanged
@@ -171,7 +171,7 @@ Public Class TypesControl
         Dim Datarow As DataRow = CType(TypesNavigator.BindingSource.Current, DataRowView).Row
         Dim FlagForzatura As Boolean
         Dim aDummy As DateTime
-        If AggiornaSingoloCampo(Datarow,
+        If frmS.ValidaCampoScalatura(Datarow,
                                 TYPE_MAXSIZE,
                                 False, "",
                                 False, False) Then
@@ -208,7 +208,7 @@ Public Class TypesControl
 
                 ' Each keystroke writes the field with the fifth argument True. The header and
                 ' variable names are refreshed only by Return or by leaving the field.
-                AggiornaSingoloCampo(Datarow,
+                frmS.ValidaCampoScalatura(Datarow,
                                 TYPE_MAXSIZE,
                                 False, "",
                                 True, False)
@@ -306,7 +306,7 @@ Public Class TypesControl
         ' If the file already exists, Yes overwrites it, Cancel aborts and any other answer asks
         ' for a name again.
         Do
-            If SalvaFile(M0File1, nomefile, TraduciTestoAlternativo("SAVE_MIXEDDES_TITLE", "STANDARD_SAVE"), "", extention, Filtro, "", False) Then
+            If SalvaFile(frmDeviceEditor, nomefile, TraduciTestoAlternativo("SAVE_MIXEDDES_TITLE", "STANDARD_SAVE"), "", extention, Filtro, "", False) Then
                 If File.Exists(nomefile) Then
                     Dim messaggio() As String = {vbCrLf & nomefile}
                     Select Case Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNoCancel, 25, messaggio)
@@ -418,7 +418,7 @@ Public Class TypesControl
         ' previous value.
         Flag_TrovatoFullMatch = Ftp_TelnetClass.FullStringMatch
         Ftp_TelnetClass.FullStringMatch = True
-        mFrm.ShowDialog(M0File1)
+        mFrm.ShowDialog(frmDeviceEditor)
         Ftp_TelnetClass.FullStringMatch = Flag_TrovatoFullMatch
         If mFrm.My_Record IsNot Nothing Then
 
@@ -451,7 +451,7 @@ Public Class TypesControl
                     datarow.Item("IsArray") = CType(datarow.Item("FactoryName"), String).EndsWith("]")
                     datarow.Item("UseMaxSize") = False
                     datarow.EndEdit()
-                    SetModified(True)
+                    SetChangedflag(True)
 
                     AggiornaVariabileName(Mode_String, False, False, "", False, True)
 
@@ -486,7 +486,7 @@ Public Class TypesControl
         If GestioneEventiAttiva Then
             If TYPE_NOTES.Enabled Then
                 Dim Datarow As DataRow = CType(TypesNavigator.BindingSource.Current, DataRowView).Row
-                AggiornaSingoloCampo(Datarow,
+                frmS.ValidaCampoScalatura(Datarow,
                                 TYPE_NOTES,
                                 False, "",
                                 False, False)
@@ -514,7 +514,7 @@ Public Class TypesControl
         If GestioneEventiAttiva Then
             If TextSelectorAddress.Enabled Then
                 Dim datarow As DataRow = CType(TypesNavigator.BindingSource.Current, DataRowView).Row
-                If AggiornaSingoloCampo(datarow,
+                If frmS.ValidaCampoScalatura(datarow,
                                   TextSelectorAddress,
                                  False, "",
                                   False,
@@ -537,7 +537,7 @@ Public Class TypesControl
         If GestioneEventiAttiva Then
             If TextSelectorValue.Enabled Then
                 Dim datarow As DataRow = CType(TypesNavigator.BindingSource.Current, DataRowView).Row
-                If AggiornaSingoloCampoNumeric(datarow,
+                If frmS.ValidaCampoScalatura(datarow,
                         TextSelectorValue,
                         False, "",
                         False,

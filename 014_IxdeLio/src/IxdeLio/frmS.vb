@@ -4,7 +4,7 @@ Imports CalneZa.StringModule
 Namespace IxdeLio
 ''' <summary>
 ''' The scaling editor's (FrmScalingEdit) exchange with the panels that open it: the scaling row it edits,
-''' whether OK closed it, and the checks of its fields (each field's Tag names the row's column).
+''' whether OK closed it, and the checks of its fields (each field's Tag, else its name or the part of it after the first _, names the row's column).
 ''' </summary>
 Module frmS
 
@@ -24,7 +24,8 @@ Module frmS
     ''' </summary>
     Public Function ValidaCampoScalatura(ByVal riga As DataRow, ByRef campo As Control, ByVal ammettiVuoto As Boolean, ByVal valoreSeVuoto As String, ByVal soloVerifica As Boolean, ByVal segnala As Boolean) As Boolean
         If riga Is Nothing OrElse campo Is Nothing Then Return False
-        Dim colonna As String = CStr(campo.Tag)
+        Dim colonna As String = If(TypeOf campo.Tag Is String AndAlso CStr(campo.Tag) <> "", CStr(campo.Tag), campo.Name)
+        If Not riga.Table.Columns.Contains(colonna) Then colonna = colonna.Substring(colonna.IndexOf("_"c) + 1)
         If Not riga.Table.Columns.Contains(colonna) Then Return False
         Dim testo As String = Trim(campo.Text)
         If testo = "" AndAlso ammettiVuoto Then testo = valoreSeVuoto
@@ -68,7 +69,6 @@ Module frmS
             riga(prefisso & "Max") = massimo
         Next
     End Sub
-
 
 End Module
 End Namespace
