@@ -80,7 +80,7 @@ Partial Public Class ArrayContainerControl
                                             AggiornaTipoInListaArray()
 
                                             Type = CType(MyNavigator.BindingSource.Current, DataRowView).Item("Type")
-                                            ArrayGlobals.popola_campi_vettore(MyNavigator, Groups)
+                                            popola_campi_vettore(MyNavigator, Groups)
                                             ' Groups is filled by the call above, so the selection
                                             ' count reflects the new record.
                                             eliminaLinkAGruppo.Enabled = (Groups.SelectedRows.Count > 0)
