@@ -270,15 +270,15 @@ Partial Friend Class frmDeviceEditor
     Private Sub FromMainGlobalIndexToChannelsNavigator(sender As Object, e As System.EventArgs)
 
         ' Requires Position < Count, so an out-of-range position never reaches ValorizzaControlli.
-        If GetChannelsControl().ChannelsNavigator.Enabled And _ChannelExpandableCollection.List.Count >= _ChannelExpandableCollection.Position + 1 Then
-            ValorizzaControlli(_ChannelExpandableCollection.Position, False)
+        If GetChannelsControl().ChannelsNavigator.Enabled And GetChannelsControl().ChannelsNavigator.BindingSource.List.Count >= GetChannelsControl().ChannelsNavigator.BindingSource.Position + 1 Then
+            GetChannelsControl().VisualizzaCanale(GetChannelsControl().ChannelsNavigator.BindingSource.Position, False)
         End If
     End Sub
 
     Private Sub FromMainGlobalIndexToVirtualChannelsNavigator(sender As Object, e As System.EventArgs)
 
-        If MDIVirtualChannels.VirtualChannelsNavigator.Enabled And _VirtualChannelCollection.List.Count >= _VirtualChannelCollection.Position + 1 Then
-            ValorizzaControlliVirtuali(_VirtualChannelCollection.Position, False)
+        If GetVirtualChannelsControl().VirtualChannelsNavigator.Enabled And GetVirtualChannelsControl().VirtualChannelsNavigator.BindingSource.List.Count >= GetVirtualChannelsControl().VirtualChannelsNavigator.BindingSource.Position + 1 Then
+            ValorizzaControlliVirtuali(GetVirtualChannelsControl().VirtualChannelsNavigator.BindingSource.Position, False)
         End If
     End Sub
 
@@ -310,7 +310,7 @@ Partial Friend Class frmDeviceEditor
         ' A description containing "|" is rejected and the prompt is shown again. Cancelling
         ' leaves the current text unchanged.
         Do
-            _NomeND = InputBoxDialogo(LanguageMessagesFolder, LanguageMessagesFile, SharedVars.Extern_LinguaSel, 23, _words, DescrizioneDiTabCan.Text, "", escape, False)
+            _NomeND = CalneZa.FormAndControlModule.Gestione_InputBox(Me, Text, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 23, _words, DescrizioneDiTabCan.Text, "", escape, False)
             If escape = True Then
                 Exit Sub
             End If
@@ -341,7 +341,7 @@ Partial Friend Class frmDeviceEditor
         ' automatic-validation setting is.
         EnableAutomaticValidation = True 'Forced cause it is manually forced
         Dim _ElfDate As DateTime
-        Dim _ElfFileName As String = GetSourceId_for_ProjectName_for_Versione(_ElfDate)
+        Dim _ElfFileName As String = GetELFName(_ElfDate)
 
         If Not ElfClassObject Is Nothing Then
             ElfClassObject.Dispose()

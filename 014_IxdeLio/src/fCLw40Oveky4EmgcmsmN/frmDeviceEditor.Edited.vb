@@ -19,6 +19,14 @@ Partial Friend Class frmDeviceEditor
         validaIstantaneo.Enabled = pending AndAlso Not locked
     End Sub
 
+    ''' <summary>The device's description (TabCan.Descrizione) as shown or edited; the device changed when it differs.</summary>
+    Public Sub TitoloModificaDes(ByVal descrizione As String)
+        Dim row As DataRow = DeviceDataSet.Tables("TabCan").Rows(0)
+        If CalneZa.StringModule.StringaNonNull(row, "Descrizione") = descrizione Then Exit Sub
+        row("Descrizione") = descrizione
+        AziendaDeviceModified(True)
+    End Sub
+
     ''' <summary>The window's and the panels' handlers run (True) or stand still while the code fills the controls.</summary>
     Public Sub SetEventsEnabled(ByVal enabled As Boolean)
         EventiAbilitati = enabled
