@@ -44,7 +44,27 @@ Partial Public Class ArrayContainerControl
             Case 3 'Cuboidi
                 Me.NomeTabella = "CalibrationCuboids"
         End Select
+
+        ' The breakpoint controls of the bands kept: the values and each axis, on this panel's navigator.
+        ValuesBp = BandaBp(ValueBand, "Var_")
+        Bp1 = BandaBp(Bp1Band, "BreakPoint1_")
+        Bp2 = BandaBp(Bp2band, "BreakPoint2_")
+        Bp3 = BandaBp(Bp3Band, "BreakPoint3_")
     End Sub
+
+    Private ValuesBp, Bp1, Bp2, Bp3 As BpControl
+
+    ''' <summary>The breakpoint control of a band the panel keeps, its columns under prefisso; Nothing for a band removed.</summary>
+    Private Function BandaBp(ByVal banda As DevComponents.DotNetBar.TabItem, ByVal prefisso As String) As BpControl
+        If Not ArrayTabControl.Tabs.Contains(banda.Name) Then Return Nothing
+        Dim controllo As New BpControl(0, _codTipo, prefisso) With {.Dock = DockStyle.Fill}
+        banda.AttachedControl.Controls.Add(controllo)
+        AddHandler controllo.BPCountChanged, AddressOf ArrayBPXCOUNTChanged
+        AddHandler controllo.BPPrefixStatusChanged, AddressOf ArrayBPPrefixStatusChanged
+        AddHandler controllo.ReloadArrayItemFromBP, AddressOf ReloadArrayItem
+        AddHandler controllo.CheckExportToAsap2, AddressOf CheckExportToAsap2_Method
+        Return controllo
+    End Function
 
     Public Sub TYPES_LIST_SelectedIndexChanged_Code(ByRef TYPES_Code As Integer)
 
@@ -77,32 +97,32 @@ Partial Public Class ArrayContainerControl
                     Select Case _codTipo
                         Case 1 'Curve
                             'riflettere le modifiche anche su bp3
-                            AggiornaVariabiliModificabiliBpArray(CurveBreakPoint1Axis(), "BreakPoint1_")
-                            MostraVariabiliModificabili(CurveBreakPoint1Axis())
-                            DataGridVariabili_Utilizzo(CurveBreakPoint1Axis())
+                            AggiornaVariabiliModificabiliBpArray(Bp1, "BreakPoint1_")
+                            MostraVariabiliModificabili(Bp1)
+                            DataGridVariabili_Utilizzo(Bp1)
                         Case 2 'Mappe
                             'riflettere le modifiche anche su bp4
-                            AggiornaVariabiliModificabiliBpArray(MapBreakPoint1Axis(), "BreakPoint1_")
-                            MostraVariabiliModificabili(MapBreakPoint1Axis())
-                            DataGridVariabili_Utilizzo(MapBreakPoint1Axis())
+                            AggiornaVariabiliModificabiliBpArray(Bp1, "BreakPoint1_")
+                            MostraVariabiliModificabili(Bp1)
+                            DataGridVariabili_Utilizzo(Bp1)
                             'riflettere le modifiche anche su bp5
-                            AggiornaVariabiliModificabiliBpArray(MapBreakPoint2Axis(), "BreakPoint2_")
-                            MostraVariabiliModificabili(MapBreakPoint2Axis())
-                            DataGridVariabili_Utilizzo(MapBreakPoint2Axis())
+                            AggiornaVariabiliModificabiliBpArray(Bp2, "BreakPoint2_")
+                            MostraVariabiliModificabili(Bp2)
+                            DataGridVariabili_Utilizzo(Bp2)
 
                         Case 3 'Cuboidi
                             'riflettere le modifiche anche su bp1
-                            AggiornaVariabiliModificabiliBpArray(CuboidBreakPoint1Axis(), "BreakPoint1_")
-                            MostraVariabiliModificabili(CuboidBreakPoint1Axis())
-                            DataGridVariabili_Utilizzo(CuboidBreakPoint1Axis())
+                            AggiornaVariabiliModificabiliBpArray(Bp1, "BreakPoint1_")
+                            MostraVariabiliModificabili(Bp1)
+                            DataGridVariabili_Utilizzo(Bp1)
                             'riflettere le modifiche anche su bp2
-                            AggiornaVariabiliModificabiliBpArray(CuboidBreakPoint2Axis(), "BreakPoint2_")
-                            MostraVariabiliModificabili(CuboidBreakPoint2Axis())
-                            DataGridVariabili_Utilizzo(CuboidBreakPoint2Axis())
+                            AggiornaVariabiliModificabiliBpArray(Bp2, "BreakPoint2_")
+                            MostraVariabiliModificabili(Bp2)
+                            DataGridVariabili_Utilizzo(Bp2)
                             'riflettere le modifiche anche su bp3
-                            AggiornaVariabiliModificabiliBpArray(CuboidBreakPoint3Axis(), "BreakPoint3_")
-                            MostraVariabiliModificabili(CuboidBreakPoint3Axis())
-                            DataGridVariabili_Utilizzo(CuboidBreakPoint3Axis())
+                            AggiornaVariabiliModificabiliBpArray(Bp3, "BreakPoint3_")
+                            MostraVariabiliModificabili(Bp3)
+                            DataGridVariabili_Utilizzo(Bp3)
                     End Select
 
                     RefreshNavigator()

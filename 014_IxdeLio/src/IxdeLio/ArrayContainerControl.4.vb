@@ -21,7 +21,6 @@ Partial Public Class ArrayContainerControl
     ''' Values outside 0 to 3 match no Case below: no fields are refreshed and no type list is
     ''' filtered, but the side bar is still updated.
     ''' </summary>
-    Dim _CalibType As Byte      '0=var 1=curve 2=2Dmap 3=3Dmap
 
 
     Public Sub CambiaRecordSecco()
@@ -73,7 +72,7 @@ Partial Public Class ArrayContainerControl
                                                         Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
 
                                     Dim Type As Integer
-                                    Select Case Me._CalibType
+                                    Select Case Me._codTipo
                                         Case 0
                                             ' The type list is filtered for the new row before the
                                             ' fields are filled, so each case calls this first.
@@ -87,10 +86,10 @@ Partial Public Class ArrayContainerControl
                                             ' For shape 0 the single recordset is refreshed with
                                             ' the "BreakPoint1_" prefix, and VarTypeChangedField
                                             ' is not called.
-                                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.VariableArrayRecordset, "BreakPoint1_")
+                                            AggiornaVariabiliModificabiliBpArray(Bp1, "BreakPoint1_")
 
-                                            HighlightChangedField(ArrayGlobals.VariableArrayRecordset)
-                                            SpinEditChangedField(ArrayGlobals.VariableArrayRecordset)
+                                            HighlightChangedField(Bp1)
+                                            SpinEditChangedField(Bp1)
                                             ' The size is recalculated only after every recordset
                                             ' for this shape has been refreshed.
                                             RicalcolaSize()
@@ -141,19 +140,19 @@ Partial Public Class ArrayContainerControl
                                             popola_campi_vettore(MyNavigator, Groups)
 
                                             eliminaLinkAGruppo.Enabled = (Groups.SelectedRows.Count > 0)
-                                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.Var_ArrayRecordset, "Var_")
+                                            AggiornaVariabiliModificabiliBpArray(ValuesBp, "Var_")
 
-                                            HighlightChangedField(ArrayGlobals.Var_ArrayRecordset)
-                                            SpinEditChangedField(ArrayGlobals.Var_ArrayRecordset)
-                                            VarTypeChangedField(ArrayGlobals.Var_ArrayRecordset)
+                                            HighlightChangedField(ValuesBp)
+                                            SpinEditChangedField(ValuesBp)
+                                            VarTypeChangedField(ValuesBp)
 
                                             ' Here the breakpoint axis comes from
                                             ' CalibrationArrayRecordset, but it is refreshed with
                                             ' the "BreakPoint1_" prefix.
-                                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.CalibrationArrayRecordset, "BreakPoint1_")
+                                            AggiornaVariabiliModificabiliBpArray(Bp1, "BreakPoint1_")
 
-                                            HighlightChangedField(ArrayGlobals.CalibrationArrayRecordset)
-                                            SpinEditChangedField(ArrayGlobals.CalibrationArrayRecordset)
+                                            HighlightChangedField(Bp1)
+                                            SpinEditChangedField(Bp1)
                                             RicalcolaSize()
                                             ComboTypeChangedField(ArrayGlobals.LoadingCurvesRecordset, DeviceDataSet.Tables("CalibrationCurves"))
 
@@ -170,19 +169,19 @@ Partial Public Class ArrayContainerControl
 
                                             popola_campi_vettore(MyNavigator, Groups)
                                             eliminaLinkAGruppo.Enabled = (Groups.SelectedRows.Count > 0)
-                                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.Var_MapRecordset, "Var_")
+                                            AggiornaVariabiliModificabiliBpArray(ValuesBp, "Var_")
 
-                                            HighlightChangedField(ArrayGlobals.Var_MapRecordset)
-                                            SpinEditChangedField(ArrayGlobals.Var_MapRecordset)
-                                            VarTypeChangedField(ArrayGlobals.Var_MapRecordset)
+                                            HighlightChangedField(ValuesBp)
+                                            SpinEditChangedField(ValuesBp)
+                                            VarTypeChangedField(ValuesBp)
 
-                                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.BreakPoint1_MapRecordset, "BreakPoint1_")
-                                            HighlightChangedField(ArrayGlobals.BreakPoint1_MapRecordset)
-                                            SpinEditChangedField(ArrayGlobals.BreakPoint1_MapRecordset)
+                                            AggiornaVariabiliModificabiliBpArray(Bp1, "BreakPoint1_")
+                                            HighlightChangedField(Bp1)
+                                            SpinEditChangedField(Bp1)
 
-                                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.BreakPoint2_MapRecordset, "BreakPoint2_")
-                                            HighlightChangedField(ArrayGlobals.BreakPoint2_MapRecordset)
-                                            SpinEditChangedField(ArrayGlobals.BreakPoint2_MapRecordset)
+                                            AggiornaVariabiliModificabiliBpArray(Bp2, "BreakPoint2_")
+                                            HighlightChangedField(Bp2)
+                                            SpinEditChangedField(Bp2)
                                             RicalcolaSize()
                                             ComboTypeChangedField(ArrayGlobals.LoadingMapsRecordset, DeviceDataSet.Tables("CalibrationMaps"))
 
@@ -198,23 +197,23 @@ Partial Public Class ArrayContainerControl
 
                                             popola_campi_vettore(MyNavigator, Groups)
                                             eliminaLinkAGruppo.Enabled = (Groups.SelectedRows.Count > 0)
-                                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.Var_CuboidRecordset, "Var_")
+                                            AggiornaVariabiliModificabiliBpArray(ValuesBp, "Var_")
 
-                                            HighlightChangedField(ArrayGlobals.Var_CuboidRecordset)
-                                            SpinEditChangedField(ArrayGlobals.Var_CuboidRecordset)
-                                            VarTypeChangedField(ArrayGlobals.Var_CuboidRecordset)
+                                            HighlightChangedField(ValuesBp)
+                                            SpinEditChangedField(ValuesBp)
+                                            VarTypeChangedField(ValuesBp)
 
-                                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.BreakPoint1_CuboidRecordset, "BreakPoint1_")
-                                            HighlightChangedField(ArrayGlobals.BreakPoint1_CuboidRecordset)
-                                            SpinEditChangedField(ArrayGlobals.BreakPoint1_CuboidRecordset)
+                                            AggiornaVariabiliModificabiliBpArray(Bp1, "BreakPoint1_")
+                                            HighlightChangedField(Bp1)
+                                            SpinEditChangedField(Bp1)
 
-                                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.BreakPoint2_CuboidRecordset, "BreakPoint2_")
-                                            HighlightChangedField(ArrayGlobals.BreakPoint2_CuboidRecordset)
-                                            SpinEditChangedField(ArrayGlobals.BreakPoint2_CuboidRecordset)
+                                            AggiornaVariabiliModificabiliBpArray(Bp2, "BreakPoint2_")
+                                            HighlightChangedField(Bp2)
+                                            SpinEditChangedField(Bp2)
 
-                                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.BreakPoint3_CuboidRecordset, "BreakPoint3_")
-                                            HighlightChangedField(ArrayGlobals.BreakPoint3_CuboidRecordset)
-                                            SpinEditChangedField(ArrayGlobals.BreakPoint3_CuboidRecordset)
+                                            AggiornaVariabiliModificabiliBpArray(Bp3, "BreakPoint3_")
+                                            HighlightChangedField(Bp3)
+                                            SpinEditChangedField(Bp3)
                                             RicalcolaSize()
                                             ComboTypeChangedField(ArrayGlobals.LoadingCuboidsRecordset, DeviceDataSet.Tables("CalibrationCuboids"))
 
@@ -425,7 +424,7 @@ Partial Public Class ArrayContainerControl
                 ' together.
                 Select Case Convert.ToInt32(CType(MyNavigator.BindingSource.Current, DataRowView).Row.Item("NbyteSingleValue"))
                     Case 1
-                        Select Case Me._CalibType
+                        Select Case Me._codTipo
                             Case 0
                                 ' IDs are compared as two-character text, so the leading zero must
                                 ' be kept in every filter ("02", not "2").
@@ -445,7 +444,7 @@ Partial Public Class ArrayContainerControl
 
                         End Select
                     Case 2
-                        Select Case Me._CalibType
+                        Select Case Me._codTipo
                             Case 0
                                 TrovaTypesRowsConSelect("(Type='CalibrationObjectType') AND (ID='61')", _dsTipiVariabileArray)
                                 FillTypeLlist(_dsTipiVariabileArray)
@@ -460,7 +459,7 @@ Partial Public Class ArrayContainerControl
                                 FillTypeLlist(_dsTipiArrayHibrid)
                         End Select
                     Case Else
-                        Select Case Me._CalibType
+                        Select Case Me._codTipo
                             Case 0
                                 TrovaTypesRowsConSelect("(Type='CalibrationObjectType') AND (ID='60' OR ID='61')", _dsTipiVariabileArray)
                                 FillTypeLlist(_dsTipiVariabileArray)

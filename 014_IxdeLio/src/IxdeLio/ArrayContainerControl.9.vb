@@ -47,7 +47,7 @@ Partial Public Class ArrayContainerControl
                     V_Control.SetBpAsseCondiviso(True)
                     ' These are the shared-axis rows with the same FactoryName and
                     ' CalibrationTypeID as the current row.
-                    V_Control.righessecondiviso = My.MyDbDataInfo.DSCalibrationSharedAxes.Tables("CalibrationSharedAxes").Select("FactoryName='" + CType(myrigacorrente(prefisso + "FactoryName"), String) + "' AND CalibrationTypeID='" + CType(myrigacorrente("CalibrationTypeID"), String) + "'")
+                    V_Control.righessecondiviso = DeviceDataSet.Tables("CalibrationSharedAxes").Select("FactoryName='" + CType(myrigacorrente(prefisso + "FactoryName"), String) + "' AND CalibrationTypeID='" + CType(myrigacorrente("CalibrationTypeID"), String) + "'")
                 Else
                     V_Control.BpBar.ChangeItem(BreakPoint_Generic.ControlList.Factoryname, Nothing, Nothing, Nothing, Nothing, False, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
                     V_Control.SetBpAsseCondiviso(False)
