@@ -56,6 +56,7 @@ End Namespace
 
 Namespace IxdeLio
 Partial Class Memory_Control
+    Private ServerOnClient As Boolean
     Private AbilitazioniInFunzioneDiExpertMode As Boolean
     Private DuranteInizializzazione As Boolean
     Private MMReadyToWork As Boolean

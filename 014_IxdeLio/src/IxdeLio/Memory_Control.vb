@@ -34,5 +34,12 @@ Partial Public Class Memory_Control
 
     End Sub
 
+    ''' <summary>The position box moves the memory map only once the panel is ready and not being filled.</summary>
+    Private ReadOnly Property MemoryMapNavigationEnabled As Boolean
+        Get
+            Return MMReadyToWork AndAlso Not DuranteInizializzazione
+        End Get
+    End Property
+
 End Class
 End Namespace

@@ -237,7 +237,7 @@ Partial Public Class Values_Control
                                 Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 90)
                                 acceptedTypeCodeNumber = CInt(cvRow("Type"))
                             Else
-                                newToolTip = MainFormWrapper.Msg("ToolTip", "NAMEANDDATEFIELD_CONVENTION")
+                                newToolTip = GetLangItem("ToolTip", "NAMEANDDATEFIELD_CONVENTION")
                             End If
                         End If
 
@@ -346,7 +346,7 @@ Partial Public Class Values_Control
     Private Sub Values_Pulsante_validazione_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Values_Pulsante_validazione.Click
         If Not CalibrationValueProxy.AutomaticValidationIsEnabled Then
             CalibrationValueProxy.AutomaticValidationIsEnabled = True
-            MainFormWrapper.MainFormRef.AutomaticValidationIsEnabled.Checked = CalibrationValueProxy.AutomaticValidationIsEnabled
+            frmDeviceEditor.AutomaticValidationIsEnabled.Checked = CalibrationValueProxy.AutomaticValidationIsEnabled
         End If
         Refresh_Validate_Values()
     End Sub
