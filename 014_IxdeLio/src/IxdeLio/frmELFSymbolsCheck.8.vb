@@ -213,10 +213,10 @@ SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                         ' all map to unknownContinuousPUR.
                         Select Case CByte(lista.My_Record(i)("ELFVarType"))
 
-                            Case ElfVarTypeCodes.Character_Unknown, ElfVarTypeCodes.Integer_Unsigned_or_Signed
+                            Case TALDARIO.ELF.Sections.Dwarf_analyzer.ELFVarTypeS.UNDEFINED, TALDARIO.ELF.Sections.Dwarf_analyzer.ELFVarTypeS.UNSIGNED
                                 objectType = DirectCast(PURTypes.unknownContinuousPUR, Integer)
 
-                            Case ElfVarTypeCodes.Float
+                            Case TALDARIO.ELF.Sections.Dwarf_analyzer.ELFVarTypeS.FLOAT
                                 objectType = DirectCast(PURTypes.FloatBigEndian_integerSingleValue, Integer)
 
                             Case Else
