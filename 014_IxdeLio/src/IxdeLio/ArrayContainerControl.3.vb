@@ -54,6 +54,15 @@ Partial Public Class ArrayContainerControl
 
     Private ValuesBp, Bp1, Bp2, Bp3 As BpControl
 
+    ''' <summary>The wait cursor on the grid while a change is carried through the array (InAttesaFalse: the plain one again).</summary>
+    Private Sub InAttesaTrue(ByVal griglia As Control)
+        griglia.Cursor = Cursors.WaitCursor
+    End Sub
+
+    Private Sub InAttesaFalse(ByVal griglia As Control)
+        griglia.Cursor = Cursors.Default
+    End Sub
+
     ''' <summary>The breakpoint control of a band the panel keeps, its columns under prefisso; Nothing for a band removed.</summary>
     Private Function BandaBp(ByVal banda As DevComponents.DotNetBar.TabItem, ByVal prefisso As String) As BpControl
         If Not ArrayTabControl.Tabs.Contains(banda.Name) Then Return Nothing

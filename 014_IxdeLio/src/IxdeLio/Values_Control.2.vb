@@ -134,7 +134,7 @@ Partial Public Class Values_Control
                                         ' swallowed, and Modified is still set below.
                                         If CInt(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("SubType")) <> InputSubTypeCodeNumber Then
                                             CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("SubType") = InputSubTypeCodeNumber
-                                            ImpostaModificheNonSalvate(True)
+                                            SetChangedflag(True)
                                             RichiamaSalvataggioLayout()
                                         End If
                                     Catch ex As Exception
@@ -192,7 +192,7 @@ Partial Public Class Values_Control
                             ' set the check state
                             CType(Values_Navigator.BindingSource.Current, DataRowView).Row(propertyItem.Name) = checkState
 
-                            ImpostaModificheNonSalvate(True)
+                            SetChangedflag(True)
                             RichiamaSalvataggioLayout()
                             SetAllColumnTypeModifiedToDefault(VALUES_ALL)
 
@@ -461,7 +461,7 @@ Partial Public Class Values_Control
                     IsRefreshingAll = False
                     SetAllFormsUserControlsReadOnly(WereReadOnly)
 
-                    ImpostaModificheNonSalvate(True)
+                    SetChangedflag(True)
                     RichiamaSalvataggioLayout()
                     ' The flag passed is whether any value is left for the current
                     ' CalibrationTypeID.

@@ -150,19 +150,19 @@ Partial Public Class Values_Control
         If StavamoLavorando Then
             If Not CurrentRecordUsesFormula() Then
                 frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageScalings")
-                For i As Integer = 0 To WindowForScalings.ScalingsNavigator.BindingSource.Count - 1
-                    Dim Riga As DataRow = DirectCast(WindowForScalings.ScalingsNavigator.BindingSource.List.Item(i), DataRowView).Row
+                For i As Integer = 0 To GetScalingsControl().ScalingsNavigator.BindingSource.Count - 1
+                    Dim Riga As DataRow = DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.List.Item(i), DataRowView).Row
                     If CStr(Riga.Item("ID")) = ScalingIDFromRow(Riga, "Var_") Then
-                        WindowForScalings.ScalingsNavigator.BindingSource.Position = i
+                        GetScalingsControl().ScalingsNavigator.BindingSource.Position = i
                         Exit For
                     End If
                 Next
             Else
                 frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationFormulas")
-                For i As Integer = 0 To WindowForCalibrationFormulas.Formulas_Navigator.BindingSource.Count - 1
-                    Dim Riga As DataRow = DirectCast(WindowForCalibrationFormulas.Formulas_Navigator.BindingSource.List.Item(i), DataRowView).Row
+                For i As Integer = 0 To GetFormulasControl().Formulas_Navigator.BindingSource.Count - 1
+                    Dim Riga As DataRow = DirectCast(GetFormulasControl().Formulas_Navigator.BindingSource.List.Item(i), DataRowView).Row
                     If CStr(Riga.Item("ID")) = FormulaIDFromRow(Riga, "Var_") Then
-                        WindowForCalibrationFormulas.Formulas_Navigator.BindingSource.Position = i
+                        GetFormulasControl().Formulas_Navigator.BindingSource.Position = i
                         Exit For
                     End If
                 Next
