@@ -35,12 +35,6 @@ End Class
 End Namespace
 
 Namespace IxdeLio
-Partial Class GroupsControl
-    Private DeviceEditorReadyToWork As Boolean
-End Class
-End Namespace
-
-Namespace IxdeLio
 Partial Class IncrementsControl
     Private Bloccodone_eventi As Boolean
     Private FreezeFormeChannels As Boolean

@@ -530,6 +530,7 @@ Partial Class GroupsControl
         Me.NotesControl.Margin = New System.Windows.Forms.Padding(0)
         Me.NotesControl.Multiline = True
         Me.NotesControl.Name = "NotesControl"
+        Me.NotesControl.Tag = "Notes"
         Me.NotesControl.ScrollBars = System.Windows.Forms.ScrollBars.Both
         Me.NotesControl.Size = New System.Drawing.Size(230, 205)
         Me.NotesControl.TabIndex = 1

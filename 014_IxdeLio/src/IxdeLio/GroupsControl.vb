@@ -25,11 +25,11 @@ Public Class GroupsControl
         InitializeComponent()
         ' The handler is attached to the hosted text box, taken from RICERCATO_Group.Control.
         AddHandler RICERCATO_Group.Control.PreviewKeyDown, AddressOf Ricerca_PreviewKeyDown
-        RICERCATO_Group.ToolTipText = TestoSuggerimentoRicerca
+        RICERCATO_Group.ToolTipText = RicercaToolTipText
         ImpostaControllo(Me)
 
         ' Carico lingua
-        Call Carico_lingua_form(GDS_DeviceEditor.ID, SottoSequenceDeviceEditor.frmDeviceEditor, Me, "frmDeviceEditor", True)
+        Call Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, "frmDeviceEditor", True)
 
         GroupsNavigator.Visible = True
         ' These are assigned after Carico_lingua_form, so these texts are the ones shown.
@@ -37,7 +37,7 @@ Public Class GroupsControl
         Groups_Navigator_Elimina.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE", Nothing)
         Groups_Navigator_EliminaInutilizzati.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE_UNUSED", Nothing)
 
-        CentraBarraNavigazione(GroupsNavigator)
+        ImpostaNavigator(GroupsNavigator)
     End Sub
 
     ''' <summary>
@@ -46,7 +46,7 @@ Public Class GroupsControl
     ''' </summary>
     Private Sub Groups_Navigator_text_TextChanged(sender As Object, e As EventArgs) Handles Groups_Navigator_text.TextChanged
 
-        If Not FormCaricata Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         Call Aggiorna_ListaOggettiCollegatiAQuestoGruppo()
         Call Aggiorna_ListaOggettiCollegatiANessunGruppo()
@@ -136,7 +136,7 @@ Public Class GroupsControl
         txt6 = GetLangItem("frmDeviceEditor", "TAB_MAPS", Nothing)
         txt7 = GetLangItem("frmDeviceEditor", "TAB_CUBOIDS", Nothing)
 
-        If DeviceEditorReadyToWork = True Then
+        If StartupModule.ApplicationReady = True Then
 
             If GroupsNavigator IsNot Nothing Then
                 If GroupsNavigator.BindingSource IsNot Nothing Then
@@ -163,7 +163,7 @@ Public Class GroupsControl
                                     ' Rows whose descriptor is neither empty nor
                                     ' descrittore_x_conteggioRiferimentiSuiGruppi are painted
                                     ' gray, cell by cell.
-                                    Dim weakcheck As Boolean = (it.AttributoOutput = descrittore_x_conteggioRiferimentiSuiGruppi) Or (it.AttributoOutput = "")
+                                    Dim weakcheck As Boolean = (it.AttributoOutput = CurrentCalibrationTypeID) Or (it.AttributoOutput = "")
 
                                     For Each cell As DataGridViewCell In GroupRelatedObjectsList.Rows(nriga).Cells
                                         If weakcheck = False Then
@@ -224,7 +224,7 @@ Public Class GroupsControl
 
     Sub Aggiorna_Note()
 
-        If DeviceEditorReadyToWork = True Then
+        If StartupModule.ApplicationReady = True Then
 
             If GroupsNavigator IsNot Nothing Then
                 If GroupsNavigator.BindingSource IsNot Nothing Then
@@ -274,7 +274,7 @@ Public Class GroupsControl
         Dim Lista_Successivo As List(Of DatiRicerca) = New List(Of DatiRicerca)
         Dim nriga As Integer = -1
 
-        If DeviceEditorReadyToWork = True Then
+        If StartupModule.ApplicationReady = True Then
 
             If GroupsNavigator IsNot Nothing Then
                 If GroupsNavigator.BindingSource IsNot Nothing Then
@@ -338,7 +338,7 @@ Public Class GroupsControl
         nriga = -1
         For Each it As DatiRicerca In Lista_Successivo
             nriga += 1
-            Dim weakcheck As Boolean = (it.AttributoOutput = descrittore_x_conteggioRiferimentiSuiGruppi) Or (it.AttributoOutput = "")
+            Dim weakcheck As Boolean = (it.AttributoOutput = CurrentCalibrationTypeID) Or (it.AttributoOutput = "")
             If weakcheck = False Then
                 GroupFreeObjectsList.Rows(nriga).DefaultCellStyle.BackColor = Color.Gray
             Else
@@ -418,7 +418,7 @@ Public Class GroupsControl
             Dim nuoviFiltri As String
             nuoviFiltri = "ID='" & nuovoGruppone & "'"
 
-            If TrovaRecordInBaseAFiltro("Groups", nuoviFiltri, nuovoGruppone, vecchioID) Then
+            If uTrovaRecord("Groups", nuoviFiltri, nuovoGruppone, vecchioID) Then
                 Dim msgboxstring() As String = {""}
                 Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, DictionaryMessageEditor.MSG13, msgboxstring)
                 ' On a clash, GROUP_ID is set back to the old ID and no table is changed.
@@ -475,14 +475,14 @@ Public Class GroupsControl
 
         ' The answer is upper-cased, so new IDs are stored in upper case, as the group-list
         ' comparisons expect.
-        risposta = CallKeyboardInput(GDS_DeviceEditor.ID, GDS_DeviceEditor.Sequenza, SottoSequenceDeviceEditor.frmDeviceEditor, DictionaryCommonLabels.MSG_GROUPS03, lista, "", "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_.", exist, False).ToUpper
+        risposta = Filtered_Gestione_InputBox(SharedVars, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, DictionaryCommonLabels.MSG_GROUPS03, lista, "", "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_.", exist, False).ToUpper
         ' Empty input or a set exist flag ends here with no change.
         If risposta = "" Or exist = True Then Exit Sub
         ' Controllo se esiste un gruppo con questo nome
         Dim nuoviFiltri As String
         nuoviFiltri = "ID='" & risposta & "'"
         ' An ID already in Groups is refused with the same message as in the rename.
-        If TrovaRecordInBaseAFiltro("Groups", nuoviFiltri, risposta, "") Then
+        If uTrovaRecord("Groups", nuoviFiltri, risposta, "") Then
             Dim msgboxstring() As String = {""}
             Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, DictionaryMessageEditor.MSG13, msgboxstring)
             Exit Sub
@@ -537,7 +537,7 @@ Public Class GroupsControl
             c = GROUP_DATAGRID.Columns(testo & Trim(Str(SharedVars.extern_Selected_Language)))
             ' In expert mode only the current language column is shown, and its header has no
             ' language suffix.
-            If AbilitaEsperto Then
+            If ModalitaAvanzata Then
                 c.HeaderText = testo2
             Else
                 c.HeaderText = testo2 & " (" & SharedVars.LanguageNames(SharedVars.extern_Selected_Language) & ")"
@@ -561,7 +561,7 @@ Public Class GroupsControl
                 c = GROUP_DATAGRID.Columns(testo & Trim(Str(I)))
 
                 c.HeaderText = testo2 & " (" & SharedVars.LanguageNames(I) & ")"
-                c.Visible = Not (AbilitaEsperto)
+                c.Visible = Not (ModalitaAvanzata)
                 conta = conta + 1
                 c.DisplayIndex = conta
                 Call AdattaDimensioni(GROUP_DATAGRID.Columns(testo & Trim(Str(I))), c)
@@ -575,7 +575,7 @@ Public Class GroupsControl
 
     Private Sub RICERCATO_Group_KeyDown(sender As Object, e As KeyEventArgs) Handles RICERCATO_Group.KeyDown
         If e.KeyCode = Keys.Enter Then
-            Call CallFindNext(RICERCATO_Group.Text, GroupsNavigator)
+            Call GeneralControlFind(RICERCATO_Group.Text, GroupsNavigator)
         End If
     End Sub
 
@@ -632,7 +632,7 @@ Public Class GroupsControl
         Dim Nuovogruppo As String
 
         ' The current ID is offered as the default. The answer is upper-cased before the rename.
-        Nuovogruppo = CallKeyboardInput(GDS_DeviceEditor.ID, GDS_DeviceEditor.Sequenza, SottoSequenceDeviceEditor.frmDeviceEditor, DictionaryCommonLabels.MSG_GROUPS02, lista, GROUP_ID.Text, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_.", exist, False).ToUpper
+        Nuovogruppo = Filtered_Gestione_InputBox(SharedVars, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, DictionaryCommonLabels.MSG_GROUPS02, lista, GROUP_ID.Text, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_.", exist, False).ToUpper
         If exist Then Exit Sub
         If Nuovogruppo = "" Then Exit Sub
 
@@ -816,7 +816,7 @@ Public Class GroupsControl
 
     Private Sub GroupRelatedObjectsList_MouseDown(sender As Object, e As MouseEventArgs) Handles GroupRelatedObjectsList.MouseDown
         If e.Button = MouseButtons.Right Then
-            If DeviceEditorReadyToWork = True Then
+            If StartupModule.ApplicationReady = True Then
                 If GroupsNavigator IsNot Nothing Then
                     If GroupsNavigator.BindingSource IsNot Nothing Then
                         If GroupRelatedObjectsList.SelectedCells.Count > 0 Then
@@ -1178,7 +1178,7 @@ Tabella_ricerca_ricordo4:
 
     Private Sub GroupFreeObjectsList_MouseDown(sender As Object, e As MouseEventArgs) Handles GroupFreeObjectsList.MouseDown
         If e.Button = MouseButtons.Right Then
-            If DeviceEditorReadyToWork = True Then
+            If StartupModule.ApplicationReady = True Then
                 If GroupsNavigator IsNot Nothing Then
                     If GroupsNavigator.BindingSource IsNot Nothing Then
                         If GroupFreeObjectsList.SelectedCells.Count > 0 Then
@@ -1206,12 +1206,12 @@ Tabella_ricerca_ricordo4:
     End Sub
 
     Private Sub NotesControl_LostFocus(sender As Object, e As EventArgs) Handles NotesControl.LostFocus
-        If DeviceEditorReadyToWork = True Then
+        If StartupModule.ApplicationReady = True Then
             If IsExecuted = False Then
 
                 If CType(sender, TextBox).Enabled = True Then
                     Dim Ricordo As DataRow = CType(GroupsNavigator.BindingSource.Current, System.Data.DataRowView).Row
-                    Call Addvalue(Ricordo, CType(sender, TextBox), False, "", False, False)
+                    Call frmS.ValidaCampoScalatura(Ricordo, CType(sender, TextBox), False, "", False, False)
 
                 End If
             End If
@@ -1219,14 +1219,14 @@ Tabella_ricerca_ricordo4:
     End Sub
 
     Private Sub Notestxt_TextChanged(sender As Object, e As EventArgs) Handles NotesControl.TextChanged
-        If DeviceEditorReadyToWork = True Then
+        If StartupModule.ApplicationReady = True Then
             If IsExecuted = False Then
 
                 If CType(sender, TextBox).Enabled = True Then
                     Dim Ricordo As DataRow = CType(GroupsNavigator.BindingSource.Current, System.Data.DataRowView).Row
                     ' TextChanged passes True as the fifth argument to Addvalue. LostFocus and
                     ' Enter pass False.
-                    Call Addvalue(Ricordo, CType(sender, TextBox), False, "", True, False)
+                    Call frmS.ValidaCampoScalatura(Ricordo, CType(sender, TextBox), False, "", True, False)
 
                 End If
             End If
@@ -1234,12 +1234,12 @@ Tabella_ricerca_ricordo4:
     End Sub
 
     Private Sub NotesControl_KeyDown(sender As Object, e As KeyEventArgs) Handles NotesControl.KeyDown
-        If DeviceEditorReadyToWork = True Then
+        If StartupModule.ApplicationReady = True Then
 
             If CType(sender, TextBox).Enabled = True Then
                 If e.KeyCode = Keys.Enter Then
                     Dim Ricordo As DataRow = CType(GroupsNavigator.BindingSource.Current, System.Data.DataRowView).Row
-                    Call Addvalue(Ricordo, CType(sender, TextBox), False, "", False, False)
+                    Call frmS.ValidaCampoScalatura(Ricordo, CType(sender, TextBox), False, "", False, False)
 
                 End If
             End If
