@@ -92,12 +92,6 @@ End Class
 End Namespace
 
 Namespace fCLw40Oveky4EmgcmsmN
-Partial Class DistribuzioneCanId
-    Private form_already_loaded As Boolean
-End Class
-End Namespace
-
-Namespace fCLw40Oveky4EmgcmsmN
 Partial Class frmDeviceEditor
     Private CTSP_Running As Boolean
     Private CheckStart As Boolean
@@ -108,8 +102,18 @@ Partial Class frmDeviceEditor
     Friend ExpertModeActive As Boolean
     Private FeatureAddNewItem As Boolean
     Private FixedInternalNameModified As Boolean
+    Private FontScale As Single
+    Private BASE_24X24, BASE_BUTTONS, BASE_24X24B, BASE_32X32B As Single
+    Private Dat_calcolated2(6, 100) As Boolean
+    Private ImageListTabella As ImageList
+    Private PrintMemoryMap, PrintMemoryMap_KERNEL1 As Boolean
+    Private ChannelsHaveASAPName As Boolean
+    Private Select_TabPage_0_Signal As Boolean
+    Private version_exteneddevicedatabase As CalneZa.VersionModule.MyVersion
+    Private NOREAD_DB, IsRebuilding, UserClick, bIgnora_LoadProject_RaiseEvent, GRUPPO_AFFERENTE_MSGBOX, FromHandlerNotOking As Boolean
+    Private MustSetELFKernelFlag, MustSetKernelFlag As Boolean
+    Private g_VISIBILITY_FORCED_MODE As Boolean
     Private IsElfOriented As Boolean
-    Private LockEvents As Boolean
     Private UseElf As Boolean
 End Class
 End Namespace

@@ -26,9 +26,9 @@ Partial Friend Class frmDeviceEditor
     Private Sub SpeTabManToolStripMenuItem_Click(ByVal e As Object, ByVal m As System.EventArgs) Handles SpeTabManToolStripMenuItem.Click
 
         ' The dialog is modal, so the reload below runs only after it closes.
-        IMoQ3vOM1mGIgtN9Q1Tm.A64OMpV4Dqu.FrmSpecialFunctions.ShowDialog(Sl80lZXPeXq)
+        FrmSpecialFunctions.ShowDialog(Me)
 
-        u7m9xa00ThIPqItsxYvl.uOd00h3D3EK()
+        MakeSaveButtonsAvailable(False)
 
         If o3Gxkr0IjStCC3rjNF9N.S3A0OPf3FgU Then
 
@@ -38,11 +38,11 @@ Partial Friend Class frmDeviceEditor
             NewFileName = u7m9xa00ThIPqItsxYvl.oH50Qx5Eh6g(FileDate)
             ' The previous ElfClass is disposed before it is replaced, so only one instance is
             ' held at a time.
-            If NRu0U60KUZ4 IsNot Nothing Then
-                NRu0U60KUZ4.Dispose()
-                NRu0U60KUZ4 = Nothing
+            If ElfClassObject IsNot Nothing Then
+                ElfClassObject.Dispose()
+                ElfClassObject = Nothing
             End If
-            NRu0U60KUZ4 = New ElfClass
+            ElfClassObject = New ElfClass
             Dim CheckSumEnabled As Boolean = False
             Dim ElfEcuComp As Boolean = False
             Dim SelectedEcuComp As String = ""
@@ -71,25 +71,25 @@ Partial Friend Class frmDeviceEditor
 
     Private Sub KernelCombo_SelectedIndexChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles KernelCombo.SelectedIndexChanged
         Dim NewTableShow As DataTable
-        If i1QITa0qpm6hgLV7AUhX.K7H0qHNFxbJ Then
+        If StartupModule.ApplicationReady Then
             ' NewKernel reflects the device's current kernel type. Only a change that differs from
             ' it does anything.
-            If ((KernelCombo.SelectedIndex = 0) And (o3Gxkr0IjStCC3rjNF9N.Kr90Oyc5l0T(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ).NewKernel)) Then
+            If ((KernelCombo.SelectedIndex = 0) And (DeviceSettingsList(DeviceKey).NewKernel)) Then
                 If (DeviceDataSet.Tables.Contains("PrgProgrammerHeader")) Then
                     If (Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, 7, Nothing) = MsgBoxResult.Yes) Then
                         DeviceDataSet.Tables.Remove("PrgProgrammerHeader")
                         Dim MyEnabler As Boolean
-                        e6Zir00q5SUYc05bjEtu.HKB0qqLlROo(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ, MyEnabler)
-                        lsZOjKFWOh6()
-                        u7m9xa00ThIPqItsxYvl.lbk0nNvQlj5(True)
-                        u7m9xa00ThIPqItsxYvl.uOd00h3D3EK()
+                        CaricaDeviceSettings(MyEnabler)
+                        RefreshKernelForm()
+                        SetChangedflag(True)
+                        MakeSaveButtonsAvailable(False)
                     Else
                         ' Reverting to index 1 fires this handler again. With NewKernel still set,
                         ' neither branch matches, so the revert does not prompt again or loop.
                         KernelCombo.SelectedIndex = 1
                     End If
                 End If
-            ElseIf ((KernelCombo.SelectedIndex = 1) And Not (o3Gxkr0IjStCC3rjNF9N.Kr90Oyc5l0T(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ).NewKernel)) Then
+            ElseIf ((KernelCombo.SelectedIndex = 1) And Not (DeviceSettingsList(DeviceKey).NewKernel)) Then
                 If Not (DeviceDataSet.Tables.Contains("PrgProgrammerHeader")) Then
                     Dim myresultrefresh As MsgBoxResult
                     myresultrefresh = MsgBoxResult.Yes
@@ -139,7 +139,7 @@ Partial Friend Class frmDeviceEditor
                         ' The value read back is parsed with ValEsa, and 80 is subtracted. For
                         ' example, 85 gives a KernelID of 5. Convert.ToInt32 throws
                         ' OverflowException if the result is outside the Int32 range.
-                        Dim MyKernelID As Integer = Convert.ToInt32(CDec(ValEsa(u7m9xa00ThIPqItsxYvl.adV0G7loABA(DeviceDataSet, u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.AskKernel_ScrPrg))) - 80)
+                        Dim MyKernelID As Integer = Convert.ToInt32(CDec(ValEsa(CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT2))) - 80)
 
                         ' Only results from 1 to 255 are stored. Anything else leaves the column
                         ' default of 0.
@@ -151,10 +151,10 @@ Partial Friend Class frmDeviceEditor
                         ' so they run with it present.
                         DeviceDataSet.Tables.Add(NewTableShow)
                         Dim MyEnabler As Boolean
-                        e6Zir00q5SUYc05bjEtu.HKB0qqLlROo(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ, MyEnabler)
-                        lsZOjKFWOh6()
-                        u7m9xa00ThIPqItsxYvl.lbk0nNvQlj5(True)
-                        u7m9xa00ThIPqItsxYvl.uOd00h3D3EK()
+                        CaricaDeviceSettings(MyEnabler)
+                        RefreshKernelForm()
+                        SetChangedflag(True)
+                        MakeSaveButtonsAvailable(False)
                     Else
                         ' Reverting to 0 re-enters this handler. Index 0 without NewKernel matches
                         ' neither branch, so nothing else happens.
@@ -168,7 +168,7 @@ Partial Friend Class frmDeviceEditor
 
     Private Sub LineApp_SelectedIndexChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles LineApp.SelectedIndexChanged
         KblOwPXr4Zo()
-        iZKOwYXvpG9()
+        AggiornaColoreDebugUtilityLine()
         ' The ID_EFI layout is shown only when the application line is index 0, which is CAN.
         TableLayout_ID_EFI.Visible = (LineApp.SelectedIndex = 0)
     End Sub
@@ -178,25 +178,25 @@ Partial Friend Class frmDeviceEditor
     ''' </summary>
     Private Sub LineApp_TextChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles LineApp.TextChanged
         KblOwPXr4Zo()
-        iZKOwYXvpG9()
+        AggiornaColoreDebugUtilityLine()
         TableLayout_ID_EFI.Visible = (LineApp.SelectedIndex = 0)
     End Sub
 
     Private Sub LineKer_SelectedIndexChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles LineKer.SelectedIndexChanged
         RyHOwXPXFoq()
-        iZKOwYXvpG9()
+        AggiornaColoreDebugUtilityLine()
     End Sub
 
     Private Sub LineKer_TextChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles LineKer.TextChanged
         RyHOwXPXFoq()
-        iZKOwYXvpG9()
+        AggiornaColoreDebugUtilityLine()
     End Sub
 
     ''' <summary>
     ''' This does nothing when the flag is false or no line is selected.
     ''' </summary>
     Public Sub KblOwPXr4Zo()
-        If Not i1QITa0qpm6hgLV7AUhX.K7H0qHNFxbJ Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
         If LineApp.SelectedIndex < 0 Then Exit Sub
         Dim PysLine As String
         Select Case LineApp.SelectedIndex
@@ -260,15 +260,15 @@ Partial Friend Class frmDeviceEditor
                 DeviceDataSet.Tables("CommunicationLineSettings").Rows(0)("Line") = PysLine
                 ' The applied bit rate is computed from the whole dataset after Line has been
                 ' updated, so it uses the new line.
-                DeviceDataSet.Tables("CommunicationLineSettings").Rows(0)("Applied_BitRate") = yFI0UINsd8n.Applied_BitRate_Application_Calculation(DeviceDataSet)
+                DeviceDataSet.Tables("CommunicationLineSettings").Rows(0)("Applied_BitRate") = SharedVars.ECTDevicesXMLClassObj.Applied_BitRate_Application_Calculation(DeviceDataSet)
                 Dim MyEn As Boolean
-                e6Zir00q5SUYc05bjEtu.HKB0qqLlROo(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ, MyEn)
-                u7m9xa00ThIPqItsxYvl.uOd00h3D3EK()
+                CaricaDeviceSettings(MyEn)
+                MakeSaveButtonsAvailable(False)
             End If
         End If
-        o1TOja3IuqB(True)
-        vRGOwOLgjf2(True)
-        UH6OjCI2Gv7()
+        ValidateCanIDApp(True)
+        TextChanged_App(True)
+        Formattazione()
         InvOwB6Nh3c()
 
     End Sub
@@ -277,7 +277,7 @@ Partial Friend Class frmDeviceEditor
     ''' Line_Kernel.
     ''' </summary>
     Public Sub RyHOwXPXFoq()
-        If Not i1QITa0qpm6hgLV7AUhX.K7H0qHNFxbJ Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
         If LineKer.SelectedIndex < 0 Then Exit Sub
         Dim PysLine As String
         Select Case LineKer.SelectedIndex
@@ -333,22 +333,22 @@ Partial Friend Class frmDeviceEditor
                 DeviceDataSet.Tables("CommunicationLineSettings").Rows(0)("Line_Kernel") = PysLine
                 ' The kernel bit rate is recomputed after Line_Kernel is written, so it uses the
                 ' new line.
-                DeviceDataSet.Tables("CommunicationLineSettings").Rows(0)("Applied_BitRate_Kernel") = yFI0UINsd8n.Applied_BitRate_Kernel_Calculation(DeviceDataSet)
+                DeviceDataSet.Tables("CommunicationLineSettings").Rows(0)("Applied_BitRate_Kernel") = SharedVars.ECTDevicesXMLClassObj.Applied_BitRate_Kernel_Calculation(DeviceDataSet)
                 Dim MyEn As Boolean
-                e6Zir00q5SUYc05bjEtu.HKB0qqLlROo(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ, MyEn)
-                u7m9xa00ThIPqItsxYvl.uOd00h3D3EK()
+                CaricaDeviceSettings(MyEn)
+                MakeSaveButtonsAvailable(False)
             End If
         End If
         k4BOwRbchvv(True)
-        CZcOw1tF7Mt(True)
-        UH6OjCI2Gv7()
+        ControlloEstremi_Kernel(True)
+        Formattazione()
         btrOwbAmfCo()
         InvOwB6Nh3c()
 
     End Sub
     Public Sub cGAOwyf7nVF()
 
-        If Not i1QITa0qpm6hgLV7AUhX.K7H0qHNFxbJ Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
         Dim ExtendedID As Boolean = False
         Dim Base_u16 As Integer
         Dim IdArraytemp_u16() As String
@@ -381,7 +381,7 @@ Partial Friend Class frmDeviceEditor
                 ' error is logged and the dialog reopens.
                 Do
                     Dim newFrmBits As New FrmBits(Base_u16, IdBase_App_u16)
-                    newFrmBits.ShowDialog(Sl80lZXPeXq)
+                    newFrmBits.ShowDialog(Me)
                     ' On Cancel the format goes back to standard and the method exits before the
                     ' flag or any ID is written.
                     If newFrmBits.DialogResult = Windows.Forms.DialogResult.Cancel Then
@@ -406,12 +406,12 @@ Partial Friend Class frmDeviceEditor
                 Dim OredValue As Integer
                 OredValue = CInt(ValTollerante_EsaDecSeparatori(CanIDBaseToEcu_App.Text, False)) Or IdBitConfigurator
                 CanIDBaseToEcu_App.Text = "0x" + Hex(OredValue)
-                u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(DeviceDataSet, u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.AskApp_BaseCanId_ECUtoPC_Offset, CanIDBaseToEcu_App.Text)
+                CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT1) = CanIDBaseToEcu_App.Text
                 ' The same upper bits are ORed into the PC-to-ECU ID, so both directions share one
                 ' extended prefix.
                 OredValue = CInt(ValTollerante_EsaDecSeparatori(CanIDBaseToPC_App.Text, False)) Or IdBitConfigurator
                 CanIDBaseToPC_App.Text = "0x" + Hex(OredValue)
-                u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(DeviceDataSet, u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.AskApp_BaseCanId_PCtoECU_Offset, CanIDBaseToPC_App.Text)
+                CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT3) = CanIDBaseToPC_App.Text
             Else
                 DeviceDataSet.Tables("CAN_Id").Rows(0)("App_Extended_CAN_Id_Flag") = ExtendedID
                 Dim NewBase As Integer
@@ -420,27 +420,27 @@ Partial Friend Class frmDeviceEditor
                 ' IDs.
                 NewBase = CInt(ValTollerante_EsaDecSeparatori(CanIDBaseToEcu_App.Text, False)) And &H7FF
                 CanIDBaseToEcu_App.Text = "0x" + Hex(NewBase)
-                u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(DeviceDataSet, u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.AskApp_BaseCanId_ECUtoPC_Offset, CanIDBaseToEcu_App.Text)
+                CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT1) = CanIDBaseToEcu_App.Text
                 NewBase = CInt(ValTollerante_EsaDecSeparatori(CanIDBaseToPC_App.Text, False)) And &H7FF
                 CanIDBaseToPC_App.Text = "0x" + Hex(NewBase)
-                u7m9xa00ThIPqItsxYvl.fdK0GbvMitZ(DeviceDataSet, u7m9xa00ThIPqItsxYvl.yO31230pgVE5xoOQG3Qg.AskApp_BaseCanId_PCtoECU_Offset, CanIDBaseToPC_App.Text)
+                CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT3) = CanIDBaseToPC_App.Text
             End If
             Dim CanboolValueChanged As Boolean
 
-            e6Zir00q5SUYc05bjEtu.HKB0qqLlROo(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ, CanboolValueChanged)
+            CaricaDeviceSettings(CanboolValueChanged)
             ' Str adds a leading space to non-negative numbers, which Trim removes. The box shows
             ' the ID in decimal, then in hex.
-            CanAdrBox.Text = Trim(Str(o3Gxkr0IjStCC3rjNF9N.Kr90Oyc5l0T(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ).AskBaseCANId_Application_IDEFI)) + " (0x" + Hex(o3Gxkr0IjStCC3rjNF9N.Kr90Oyc5l0T(o3Gxkr0IjStCC3rjNF9N.aYk0OEMaiJJ).AskBaseCANId_Application_IDEFI) + ")"
-            o1TOja3IuqB(True)
-            vRGOwOLgjf2(True)
-            UH6OjCI2Gv7()
-            o1TOja3IuqB(True)
-            vRGOwOLgjf2(True)
-            UH6OjCI2Gv7()
-            u7m9xa00ThIPqItsxYvl.lbk0nNvQlj5(True)
-            u7m9xa00ThIPqItsxYvl.Of40GFGBs6N = True
-            u7m9xa00ThIPqItsxYvl.BFO0GL40lTo += vbNewLine + "CAN_Id"
-            u7m9xa00ThIPqItsxYvl.uOd00h3D3EK()
+            CanAdrBox.Text = Trim(Str(DeviceSettingsList(DeviceKey).AskBaseCANId_Application_IDEFI)) + " (0x" + Hex(DeviceSettingsList(DeviceKey).AskBaseCANId_Application_IDEFI) + ")"
+            ValidateCanIDApp(True)
+            TextChanged_App(True)
+            Formattazione()
+            ValidateCanIDApp(True)
+            TextChanged_App(True)
+            Formattazione()
+            SetChangedflag(True)
+            FixedInternalNameModified = True
+            DataModification += vbNewLine + "CAN_Id"
+            MakeSaveButtonsAvailable(False)
         End If
     End Sub
 End Class
