@@ -11,6 +11,9 @@ Partial Module DeviceModule
         End Get
     End Property
 
+    ''' <summary>The editor opens a device of the list (not a new one).</summary>
+    Public Const DeviceOpeningExistingMode As Boolean = True
+
     ''' <summary>A report shown in a read-only text box, so that its text can be selected and copied.</summary>
     Public Sub MostraMessageBoxConPossibiltaDiCopiareTestoErrore(ByVal testo As String)
         Using finestra As New Form With {.Text = My.Application.Info.Title, .Size = New Size(640, 420), .StartPosition = FormStartPosition.CenterParent, .ShowInTaskbar = False}

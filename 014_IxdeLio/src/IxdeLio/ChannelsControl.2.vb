@@ -500,7 +500,7 @@ Partial Public Class ChannelsControl
                 ' TastiLingua = 2 the column is "VarNameL2".
                 Varname = "VarNameL" & Trim(Str(SharedVars.extern_Selected_Language))
                 Desc = "DescL" & Trim(Str(SharedVars.extern_Selected_Language))
-                FactoryName = SostituisciAsterispoFattoriale(UCase(Trim(RICERCATO_Channel.Text)))
+                FactoryName = LikeStringWildcardsPlain(UCase(Trim(RICERCATO_Channel.Text)))
                 ' The field itself is the loop variable here, so it is put back to indexReset
                 ' below, and the selection moves only through SelectedRowsGridDatiChange.
                 For IndiceRecordCanaleCorrenteBase0 = IndiceRecordCanaleCorrenteBase0 + 1 To DeviceDataSet.Tables("Channels").Rows.Count - 1

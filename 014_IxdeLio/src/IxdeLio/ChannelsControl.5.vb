@@ -15,9 +15,9 @@ Partial Public Class ChannelsControl
     If HasPendingModifications() Or DeviceDataSet.HasChanges Then Exit Sub
     Dim HHSet As New DataSet
     Dim ritrasmissioneSenzadomandare As Boolean
-    If IO.File.Exists(ECT_SharedData.GetDevice_PathAndCompleteName(VariabiliLocali.DeviceId)) Then
-      If ECT_SharedData.MyReadXML_device_MACRO(MainForm, remoteDeviceManagement, AlterDeviceMode, _
-                                                 HHSet, ECT_SharedData.GetDevice_PathAndCompleteName(VariabiliLocali.DeviceId), ritrasmissioneSenzadomandare, 0, _
+    If IO.File.Exists(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice)) Then
+      If SharedVars.ECTDevicesXMLClassObj.MyReadXML_device_MACRO(frmDeviceEditor, SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, _
+                                                 HHSet, SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice), ritrasmissioneSenzadomandare, 0, _
                                                  False, False, 0, 0, Not (DeviceOpeningExistingMode), False, False, False) Then ' legge da disco il dataset
         If HHSet.Tables.Contains("Channels") Then
           Dim MemTab As DataTable = HHSet.Tables("Channels")

@@ -34,15 +34,15 @@ Partial Public Class ChannelsControl
         ' loaded.
         Me.IndiceRecordCanaleCorrenteBase0 = -1
 
-        InizializzazioneLabel()
+        ImpostaControllo(Me)
 
-        CHANNELS_ALL.RowTemplate.Height = RowHeight
+        CHANNELS_ALL.RowTemplate.Height = AltezzaRigaDgv
 
         ' Attached to the hosted control inside the search box, since PreviewKeyDown is raised
         ' there.
-        AddHandler RICERCATO_Channel.Control.PreviewKeyDown, AddressOf RicercatoEvents.RicercatoKeyDownEvent
+        AddHandler RICERCATO_Channel.Control.PreviewKeyDown, AddressOf Ricerca_PreviewKeyDown
 
-        RICERCATO_Channel.ToolTipText = RICERCATO_TOOL_MESSAGE
+        RICERCATO_Channel.ToolTipText = RicercaToolTipText
 
         RicercatoEvents.Set_Tool_On_RICERCATO(Me)
 

@@ -74,6 +74,28 @@ Partial Public Class ChannelsControl
     ''' <summary>Set while a change of the current channel must not run the groups' follow-up.</summary>
     Private DisabledChangeIndexEvent As Boolean
 
+    ''' <summary>The current channel's index in the device's channel list (its TabAdr).</summary>
+    Private ReadOnly Property TabAdrCanaleCorrente As Integer
+        Get
+            Return CInt(Val(StringaNonNull(DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0), "TabAdr")))
+        End Get
+    End Property
+
+    ''' <summary>The current channel holds a floating-point value.</summary>
+    Private Function TipoDatoInVirgolaMobile() As Boolean
+        Return StringaNonNull(DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0), "Float") = "True"
+    End Function
+
+    ''' <summary>The ECU stores the most significant byte first (the device's Microchip MC_LSBMSB off).</summary>
+    Private Function FormatoBigEndian() As Boolean
+        Return DeviceDataSet.Tables.Contains("Microchip") AndAlso DeviceDataSet.Tables("Microchip").Rows.Count > 0 AndAlso StringaNonNull(DeviceDataSet.Tables("Microchip").Rows(0), "MC_LSBMSB") <> "True"
+    End Function
+
+    ''' <summary>The search box emptied.</summary>
+    Private Sub ResetRicercato()
+        RICERCATO_Channel.Text = ""
+    End Sub
+
     ''' <summary>The grid and the navigator shown on the device's Channels table.</summary>
     Public Sub RiempiDataGridCanali()
         If ChannelsNavigator.BindingSource Is Nothing OrElse ChannelsNavigator.BindingSource.DataSource IsNot DeviceDataSet Then

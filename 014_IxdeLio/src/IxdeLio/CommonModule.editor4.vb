@@ -121,5 +121,12 @@ Partial Module CommonModule
         Return True
     End Function
 
+    ''' <summary>The height of the panels' grid rows, scaled with the screen.</summary>
+    Public ReadOnly Property AltezzaRigaDgv As Integer
+        Get
+            Return CInt(22 * ScaleFactor)
+        End Get
+    End Property
+
 End Module
 End Namespace
