@@ -35,12 +35,6 @@ End Class
 End Namespace
 
 Namespace IxdeLio
-Partial Class GroupsControl
-    Private DeviceEditorReadyToWork As Boolean
-End Class
-End Namespace
-
-Namespace IxdeLio
 Partial Class IncrementsControl
     Private Bloccodone_eventi As Boolean
     Private FreezeFormeChannels As Boolean
@@ -56,6 +50,7 @@ End Namespace
 
 Namespace IxdeLio
 Partial Class Memory_Control
+    Private ServerOnClient As Boolean
     Private AbilitazioniInFunzioneDiExpertMode As Boolean
     Private DuranteInizializzazione As Boolean
     Private MMReadyToWork As Boolean
