@@ -122,7 +122,7 @@ Partial Friend Class frmDeviceEditor
                     EventiAbilitati = True
 
                     SetEventsEnabled(True)
-                    RefreshTitle()
+                    SetTitle(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice)
                     ' The device file has moved to the base path, so the device list is refreshed.
                     ' The disassemble branch does not do this.
                     DeviceExplorer.RefreshDeviceList()
@@ -187,7 +187,7 @@ Partial Friend Class frmDeviceEditor
             EventiAbilitati = True
 
             SetEventsEnabled(True)
-            RefreshTitle()
+            SetTitle(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice)
             ag.Dispose()
 
         End If

@@ -47,6 +47,35 @@ Partial Friend Class frmDeviceEditor
         DeviceProperties.Get_Properties_ByDeviceName(SharedVars.ECTDevicesXMLClassObj, ECTCommObj, New List(Of String), False, modified, False, False, DeviceDataSet, False, DeviceFileName, DeviceKey)
     End Sub
 
+    ''' <summary>The grid of the device's further CAN ids, one row of CAN_Id_List each (none when the device has no such table).</summary>
+    Public Sub CanIDs()
+        IDGrid.Rows.Clear()
+        If DeviceDataSet.Tables.Contains("CAN_Id_List") Then
+            For Each row As DataRow In DeviceDataSet.Tables("CAN_Id_List").Rows
+                Dim efiId As Integer = CInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori(CStr(row("ToEcu_App_CAN_Id")), False) / 8)
+                Dim i As Integer = IDGrid.Rows.Add(1)
+                IDGrid.Rows(i).Cells("APP_EFI_ID").Value = efiId & " (0x" & Hex(efiId) & ")"
+                IDGrid.Rows(i).Cells("APP_PC_ECU").Value = row("ToEcu_App_CAN_Id")
+                IDGrid.Rows(i).Cells("APP_ECU_PC").Value = row("App_CAN_Id")
+                IDGrid.Rows(i).Cells("KER_PC_ECU").Value = row("ToEcu_Kernel_CAN_Id")
+                IDGrid.Rows(i).Cells("KER_ECU_PC").Value = row("Kernel_CAN_Id")
+            Next
+        End If
+        RemoveID.Enabled = IDGrid.Rows.Count > 0
+    End Sub
+
+    ''' <summary>An ELF file chosen by the user (elfName empty when the dialog is cancelled), starting from initialFile.</summary>
+    Public Sub SelectElfFile(ByVal initialFile As String, ByRef elfName As String)
+        OpenFileDialog1.Filter = "ELF (*.elf)|*.elf|*.*|*.*"
+        OpenFileDialog1.FileName = initialFile
+        elfName = If(OpenFileDialog1.ShowDialog(Me) = DialogResult.OK, OpenFileDialog1.FileName, "")
+    End Sub
+
+    ''' <summary>The window's title: its name and the device's (device index of the list).</summary>
+    Public Sub SetTitle(ByVal remote As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface, ByVal deviceIndex As Integer)
+        Text = GetLangItem(Name, "WINNAME") & " " & SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseNameFromDeviceDatabaseIndex(deviceIndex)
+    End Sub
+
     ''' <summary>The ELF file of name elfName: ELF\elfName.ELF in the devices' folder (the one holding the device's .DEV folder).</summary>
     Public Function GetElfFullPath(ByVal elfName As String) As String
         Dim devicesFolder As String = IO.Path.GetDirectoryName(IO.Path.GetDirectoryName(DeviceFileName))
