@@ -96,6 +96,40 @@ Partial Public Class ChannelsControl
         RICERCATO_Channel.Text = ""
     End Sub
 
+    ''' <summary>Set while channels take the fields of another (the inheritance dialog is open).</summary>
+    Private EREDITARIETA_DALLA_GRIGLIA As Boolean
+    Private AvoidSelectedIndexChanged As Boolean
+    ''' <summary>The inheritance source chosen last, offered again.</summary>
+    Private ReadOnly NomiSorgentiEreditarieta As String() = {""}
+
+    ''' <summary>The logger fields are offered when the device has its data logger table.</summary>
+    Private Function LoggerModificabile() As Boolean
+        Return DeviceDataSet.Tables.Contains("TabDatalogger")
+    End Function
+
+    ''' <summary>Which fields of the table are inherited (column Inheritable of the device's table_FieldSettings), as the dialog left them.</summary>
+    Private Sub SalvaImpostazioniCampi(ByVal campi As DataTable, ByVal tabella As String)
+        Dim impostazioni As DataTable = DeviceDataSet.Tables(tabella & "_FieldSettings")
+        For Each campo As DataRow In campi.Rows
+            For Each riga As DataRow In impostazioni.Select("Name='" & CStr(campo("Name")).Replace("'", "''") & "'")
+                If Not Equals(riga("Inheritable"), campo("Inheritable")) Then riga("Inheritable") = campo("Inheritable") : SetChangedflag(True)
+            Next
+        Next
+    End Sub
+
+    Private Function CampoEreditabile(ByVal tabella As String, ByVal colonna As String) As Boolean
+        If Not DeviceDataSet.Tables.Contains(tabella & "_FieldSettings") Then Return False
+        Dim righe As DataRow() = DeviceDataSet.Tables(tabella & "_FieldSettings").Select("Name='" & colonna.Replace("'", "''") & "'")
+        Return righe.Length > 0 AndAlso StringaNonNull(righe(0), "Inheritable") = "True"
+    End Function
+
+    ''' <summary>With an ELF, the channel's address, size and sign taken again from its ELF variable; aggiornati tells whether that changed it.</summary>
+    Private Sub AllineaCampiELF(ByVal conElf As Boolean, ByVal riga As DataRow, ByRef aggiornati As Boolean)
+        Dim prima As Object() = riga.ItemArray
+        If conElf Then AggiornaSimboli(riga)
+        aggiornati = Not prima.SequenceEqual(riga.ItemArray)
+    End Sub
+
     ''' <summary>The grid and the navigator shown on the device's Channels table.</summary>
     Public Sub RiempiDataGridCanali()
         If ChannelsNavigator.BindingSource Is Nothing OrElse ChannelsNavigator.BindingSource.DataSource IsNot DeviceDataSet Then
@@ -150,11 +184,10 @@ Partial Public Class ChannelsControl
         CHANNELS_ALL.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.DisplayedCells)
     End Sub
 
-    ''' <summary>The grid's headers in the language chosen (text LABEL_CH_column of the editor's menu), else the column's name.</summary>
+    ''' <summary>The grid's headers in the language chosen.</summary>
     Private Sub AggiornaIntestazioniCanali()
         For Each colonna As DataGridViewColumn In CHANNELS_ALL.Columns
-            Dim testo As String = GetLangItem("frmDeviceEditor", "LABEL_CH_" & colonna.DataPropertyName.ToUpper, Nothing)
-            colonna.HeaderText = If(testo = "", colonna.DataPropertyName, testo)
+            colonna.HeaderText = NomeCampoTradotto("Channels", colonna.DataPropertyName)
         Next
     End Sub
 

@@ -60,7 +60,7 @@ Partial Public Class ChannelsControl
 
         FormListEridita = New FrmListaOggettiDaEreditare
 
-        Call EvneZa.Carico_lingua_form(typeDB, typeLanguage_Load, FormListEridita, "frmListaStringhePlain", True)
+        Call EvneZa.Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, FormListEridita, "frmListaStringhePlain", True)
         FormListEridita.Text = GetLangItem("frmDeviceEditor", "LISTTITLE_SOURCE", Nothing)
 
         FormListEridita.My_FieldList = New DataTable
@@ -114,7 +114,7 @@ Partial Public Class ChannelsControl
             Loop
         End If
 
-        If ModalitaELF = True Then
+        If Using_ELF_For_Validation = True Then
             'Se ELF, nascondo anche i campi ELF visto che ciò comporta di cambiare le dimensioni
             Dim UsaMaxSize As Boolean = False
             ' UseMaxSize stays available only when both columns exist and every selected row has
@@ -206,7 +206,7 @@ Partial Public Class ChannelsControl
         ' be validated.
         FiltroRicerca = "(FactoryName <> '')"
 
-        If ModalitaELF Then
+        If Using_ELF_For_Validation Then
             'Per le ELF il filtro standard è settato sui soli validati
             FiltroRicerca &= " AND (Validated=true)"
         End If
@@ -238,7 +238,7 @@ Partial Public Class ChannelsControl
 
         FormListEridita.My_ColumnNameToSort = "FactoryName"
 
-        If ModalitaELF = True Then
+        If Using_ELF_For_Validation = True Then
             ReDim FormListEridita.My_ColumnNamesToShowInTheVariableList(0, 1)
             FormListEridita.My_ColumnNamesToShowInTheVariableList(0, 0) = "FactoryName"
             FormListEridita.My_ColumnNamesToShowInTheVariableList(0, 1) = NomeCampoTradotto("Channels", "FactoryName")
@@ -276,7 +276,7 @@ Partial Public Class ChannelsControl
             ' source was actually picked.
             Call SalvaImpostazioniCampi(FormListEridita.My_FieldList, "Channels")
 
-            If ModalitaELF = True Then
+            If Using_ELF_For_Validation = True Then
                 Dim FiltroS As String
 
                 ' Single quotes are doubled for the filter syntax, so a name a'b becomes 'a''b'.
@@ -339,7 +339,7 @@ Partial Public Class ChannelsControl
                 ' these two calls must stay in this order.
                 Call ValidatoDiConseguenzaAutomatica(True, DeviceDataSet.Tables("Channels").Rows(indiceRow), DeviceDataSet, False)
 
-                Call AllineaCampiELF(ModalitaELF, DeviceDataSet.Tables("Channels").Rows(indiceRow), CampiAggiornati)
+                Call AllineaCampiELF(Using_ELF_For_Validation, DeviceDataSet.Tables("Channels").Rows(indiceRow), CampiAggiornati)
                 Call AggiornaStatoRigaCanale(DeviceDataSet.Tables("Channels").Rows(indiceRow), CampiAggiornati)
 
             Next
@@ -348,19 +348,19 @@ Partial Public Class ChannelsControl
             Dim ST2 As Boolean
 
             ' The call returns the previous setting, which is restored after the commit.
-            ST2 = ImpostaAvoidModifySelectedGridRows(True)
+            ST2 = SospendiEventiCanali(True)
 
             ' Commits the copied values, and every row returns to Unchanged state.
             DeviceDataSet.Tables("Channels").AcceptChanges()
 
-            Call ImpostaAvoidModifySelectedGridRows(ST2)
+            Call SospendiEventiCanali(ST2)
         End If
 
         ' On the path that reaches this point, the dialog is disposed only after its field list
         ' and record have been read.
         FormListEridita.Dispose()
 
-        Call OttimizzaMemoria()
+        GC.Collect()
 
         EREDITARIETA_DALLA_GRIGLIA = False
 

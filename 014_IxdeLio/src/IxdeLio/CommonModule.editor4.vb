@@ -128,5 +128,11 @@ Partial Module CommonModule
         End Get
     End Property
 
+    ''' <summary>A column's name in the language chosen: text LABEL_CH_column (channels) or LABEL_C_column of the editor's menu, else the name itself.</summary>
+    Public Function NomeCampoTradotto(ByVal tabella As String, ByVal colonna As String) As String
+        Dim testo As String = GetLangItem("frmDeviceEditor", If(tabella = "Channels", "LABEL_CH_", "LABEL_C_") & colonna.ToUpper, Nothing)
+        Return If(testo = "", colonna, testo)
+    End Function
+
 End Module
 End Namespace
