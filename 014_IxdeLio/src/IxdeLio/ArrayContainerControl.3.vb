@@ -78,7 +78,7 @@ Partial Public Class ArrayContainerControl
     Public Sub TYPES_LIST_SelectedIndexChanged_Code(ByRef TYPES_Code As Integer)
 
         ' Changes that arrive while shared data is loading are ignored.
-        If OggettiCondivisi.Caricamento Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
@@ -150,7 +150,7 @@ Partial Public Class ArrayContainerControl
     End Sub
 
     Private Sub eliminaLinkAGruppo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles eliminaLinkAGruppo.Click
-        If OggettiCondivisi.Caricamento Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
@@ -171,7 +171,7 @@ Partial Public Class ArrayContainerControl
     End Sub
 
     Private Sub AggiungiLinkAGruppo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AggiungiLinkAGruppo.Click
-        If OggettiCondivisi.Caricamento Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
@@ -211,15 +211,14 @@ Partial Public Class ArrayContainerControl
     End Sub
 
     Private Sub Validazione_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Validazione.Click
-        If OggettiCondivisi.Caricamento Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
         ' Pressing validate switches automatic validation on and updates the explorer checkbox to
         ' match; this handler never switches it off.
-        If Not OggettiCondivisi.AutoValidation Then
-            OggettiCondivisi.AutoValidation = True
-            frmDeviceEditor.AutomaticValidationIsEnabled.Checked = OggettiCondivisi.AutoValidation
+        If Not frmDeviceEditor.AutomaticValidationIsEnabled.Checked Then
+            frmDeviceEditor.AutomaticValidationIsEnabled.Checked = True
         End If
 
         Select Case _codTipo

@@ -344,9 +344,8 @@ Partial Public Class Values_Control
     ''' step. It is never switched off here.
     ''' </summary>
     Private Sub Values_Pulsante_validazione_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Values_Pulsante_validazione.Click
-        If Not CalibrationValueProxy.AutomaticValidationIsEnabled Then
-            CalibrationValueProxy.AutomaticValidationIsEnabled = True
-            frmDeviceEditor.AutomaticValidationIsEnabled.Checked = CalibrationValueProxy.AutomaticValidationIsEnabled
+        If Not frmDeviceEditor.AutomaticValidationIsEnabled.Checked Then
+            frmDeviceEditor.AutomaticValidationIsEnabled.Checked = True
         End If
         Refresh_Validate_Values()
     End Sub
