@@ -81,7 +81,7 @@ Partial Friend Class frmDeviceEditor
                     ' Handlers stay off for the whole reload, so filling the controls from the
                     ' data does not run the edit handlers. They are switched back on only after
                     ' every view is loaded.
-                    EventiAbilitati = False
+                    StartupModule.ApplicationReady = False
 
                     SetEventsEnabled(False)
 
@@ -119,7 +119,7 @@ Partial Friend Class frmDeviceEditor
                     RefreshAddressFilters()
                     RefreshValidation()
                     RefreshTabs()
-                    EventiAbilitati = True
+                    StartupModule.ApplicationReady = True
 
                     SetEventsEnabled(True)
                     SetTitle(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice)
@@ -148,7 +148,7 @@ Partial Friend Class frmDeviceEditor
             ag.Refresh()
             IsRebuilding = True
 
-            EventiAbilitati = False
+            StartupModule.ApplicationReady = False
 
             SetEventsEnabled(False)
 
@@ -184,7 +184,7 @@ Partial Friend Class frmDeviceEditor
             RefreshAddressFilters()
             RefreshValidation()
             RefreshTabs()
-            EventiAbilitati = True
+            StartupModule.ApplicationReady = True
 
             SetEventsEnabled(True)
             SetTitle(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice)

@@ -97,9 +97,7 @@ Partial Class frmDeviceEditor
     Private CTSP_Running As Boolean
     Private CheckStart As Boolean
     Private ControlloDatiTabPageELF As Boolean
-    Private DBEditEnabled As Boolean
     Private EnableAutomaticValidation As Boolean
-    Private EventiAbilitati As Boolean
     Friend ExpertModeActive As Boolean
     Private FeatureAddNewItem As Boolean
     Private FixedInternalNameModified As Boolean

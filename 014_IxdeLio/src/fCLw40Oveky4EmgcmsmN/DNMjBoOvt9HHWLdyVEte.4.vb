@@ -255,9 +255,9 @@ Partial Friend Class frmDeviceEditor
     End Sub
 
     Private Sub AutomaticValidationIsRequiredByUser_CheckedChanged(sender As Object, e As System.EventArgs) Handles AutomaticValidationIsRequiredByUser.CheckedChanged
-        ' Writes happen only while EventiAbilitati is true, so checkbox changes made with events
+        ' Writes happen only while StartupModule.ApplicationReady is true, so checkbox changes made with events
         ' disabled leave ELFData and the modified flag untouched.
-        If EventiAbilitati Then
+        If StartupModule.ApplicationReady Then
             DeviceDataSet.Tables("ELFData").Rows(0).Item("AutomaticValidation") = AutomaticValidationIsRequiredByUser.Checked
             AziendaDeviceModified(True)
 
@@ -284,7 +284,7 @@ Partial Friend Class frmDeviceEditor
 
     Private Sub LSBMSB_CheckedChanged(sender As Object, e As System.EventArgs) Handles LSBMSB.CheckedChanged
         Dim QuantiSonoLeEtichettechecON As Boolean
-        If EventiAbilitati Then
+        If StartupModule.ApplicationReady Then
             ' The dialog only opens when the stored byte order differs from the checkbox.
             ' Reverting the boxes on "No" raises this event again, but the values then match, so
             ' the question is not repeated.
@@ -355,7 +355,7 @@ Partial Friend Class frmDeviceEditor
     End Sub
 
     Private Sub KernelIdBox_TextChanged(sender As Object, e As System.EventArgs) Handles KernelIdBox.TextChanged
-        If EventiAbilitati Then
+        If StartupModule.ApplicationReady Then
 
             ' Both sides go through the same parse, so only the resulting numbers are compared,
             ' not the raw text. Blue marks a value that differs from the stored one.
@@ -369,12 +369,12 @@ Partial Friend Class frmDeviceEditor
     End Sub
 
     Private Sub KernelIdBox_LostFocus(sender As Object, e As System.EventArgs) Handles KernelIdBox.LostFocus
-        If EventiAbilitati Then
+        If StartupModule.ApplicationReady Then
             KernelIdBox_Save()
         End If
     End Sub
     Private Sub KernelIdBox_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles KernelIdBox.KeyDown
-        If EventiAbilitati Then
+        If StartupModule.ApplicationReady Then
             If e.KeyCode = Keys.Enter Then
                 KernelIdBox_Save()
             End If

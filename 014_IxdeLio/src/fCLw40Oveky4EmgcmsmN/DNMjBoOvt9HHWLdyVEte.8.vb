@@ -197,7 +197,7 @@ Namespace fCLw40Oveky4EmgcmsmN
         Private Sub RestoreAfterCompare()
             Visible = True
             Enabled = True
-            ABLTables()
+            MakeSaveButtonsAvailable(False)
             Call changeDevice(GetChannelInfo().IndiceRecordCanaleCorrenteBase0, False)
             StartThread()
         End Sub
@@ -240,19 +240,19 @@ Namespace fCLw40Oveky4EmgcmsmN
 #Region "ExcludeAddRangesWhenGeneratingX"
 
         Private Sub ExcludedPrefixes_TextChanged(ByVal e As Object, ByVal m As EventArgs) Handles ExcludedPrefixes.TextChanged
-            If DBEditEnabled Then
+            If StartupModule.ApplicationReady Then
                 ' Data without this column gets it added on demand, and the database is marked as
                 ' changed.
                 If DeviceDataSet.Tables("ELFData").Columns.Contains("ExcludedPrefixes") = False Then
                     DeviceDataSet.Tables("ELFData").Columns.Add(AggiungiCampo("ExcludedPrefixes", 10, Nothing))
                     SetChangedflag(True)
-                    ABLTables()
+                    MakeSaveButtonsAvailable(False)
                 End If
                 ' The row is written only when the value differs, so unchanged text does not
                 ' trigger ABLTables.
                 If Not CStr(DeviceDataSet.Tables("ELFData").Rows(0).Item("ExcludedPrefixes")) = ExcludedPrefixes.Text Then
                     DeviceDataSet.Tables("ELFData").Rows(0).Item("ExcludedPrefixes") = ExcludedPrefixes.Text
-                    ABLTables()
+                    MakeSaveButtonsAvailable(False)
                 End If
             End If
         End Sub
@@ -267,15 +267,15 @@ Namespace fCLw40Oveky4EmgcmsmN
 
         ''' <summary>Verify the validity of the textbox information 'IncludedAddressRanges'</summary>
         Public Sub AddressRangeCheck()
-            If DBEditEnabled Then
+            If StartupModule.ApplicationReady Then
                 If DeviceDataSet.Tables("ELFData").Columns.Contains("IncludedAddressRanges") = False Then
                     DeviceDataSet.Tables("ELFData").Columns.Add(AggiungiCampo("IncludedAddressRanges", 10, Nothing))
                     SetChangedflag(True)
-                    ABLTables()
+                    MakeSaveButtonsAvailable(False)
                 End If
                 If Not CStr(DeviceDataSet.Tables("ELFData").Rows(0).Item("IncludedAddressRanges")) = IncludedAddressRanges.Text Then
                     DeviceDataSet.Tables("ELFData").Rows(0).Item("IncludedAddressRanges") = IncludedAddressRanges.Text
-                    ABLTables()
+                    MakeSaveButtonsAvailable(False)
                 End If
             End If
 
@@ -293,15 +293,15 @@ Namespace fCLw40Oveky4EmgcmsmN
         End Sub
 
         Private Sub useIncludedAddresses_CheckedChanged(ByVal e As Object, ByVal m As EventArgs) Handles useIncludedAddresses.CheckedChanged
-            If DBEditEnabled Then
+            If StartupModule.ApplicationReady Then
                 If DeviceDataSet.Tables("ELFData").Columns.Contains("UseIncludedAddressRanges") = False Then
                     DeviceDataSet.Tables("ELFData").Columns.Add(AggiungiCampo("UseIncludedAddressRanges", 1, Nothing))
                     SetChangedflag(True)
-                    ABLTables()
+                    MakeSaveButtonsAvailable(False)
                 End If
                 If Not CBool(DeviceDataSet.Tables("ELFData").Rows(0).Item("UseIncludedAddressRanges")) = useIncludedAddresses.Checked Then
                     DeviceDataSet.Tables("ELFData").Rows(0).Item("UseIncludedAddressRanges") = useIncludedAddresses.Checked
-                    ABLTables()
+                    MakeSaveButtonsAvailable(False)
                 End If
             End If
             ' The Enabled state must be set before AddressRangeCheck runs, because the check reads
@@ -350,7 +350,7 @@ Namespace fCLw40Oveky4EmgcmsmN
 
                     Next
                     RemoveID.Enabled = IDGrid.Rows.Count > 0
-                    ABLTables()
+                    MakeSaveButtonsAvailable(False)
                 End If
             End If
         End Sub

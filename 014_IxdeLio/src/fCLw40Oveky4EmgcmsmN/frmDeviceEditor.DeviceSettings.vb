@@ -76,6 +76,31 @@ Partial Friend Class frmDeviceEditor
         Text = GetLangItem(Name, "WINNAME") & " " & SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseNameFromDeviceDatabaseIndex(deviceIndex)
     End Sub
 
+    ''' <summary>The variable-name prefixes the ELF reading leaves out (ExcludedPrefixes box, separated by ; or ,).</summary>
+    Public Function ExcludedPrefixesList() As List(Of String)
+        Return ExcludedPrefixes.Text.Split({";"c, ","c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(p) p.Trim).Where(Function(p) p <> "").ToList()
+    End Function
+
+    ''' <summary>
+    ''' The address ranges the ELF reading keeps (IncludedAddressRanges box: start-end pairs, hexadecimal 0x… or decimal,
+    ''' separated by ; or ,); errore is set when a pair cannot be read or ends before it starts.
+    ''' </summary>
+    Public Function ParseIncludedAddressRanges(ByRef errore As Boolean) As List(Of TALDARIO.ELF.Sections.Dwarf_analyzer.AddressRange)
+        Dim ranges As New List(Of TALDARIO.ELF.Sections.Dwarf_analyzer.AddressRange)
+        errore = False
+        For Each pair As String In IncludedAddressRanges.Text.Split({";"c, ","c}, StringSplitOptions.RemoveEmptyEntries)
+            Dim ends As String() = pair.Split("-"c)
+            Dim startError, endError As Boolean
+            If ends.Length <> 2 Then errore = True : Continue For
+            Dim r As TALDARIO.ELF.Sections.Dwarf_analyzer.AddressRange
+            r.startAddress = CUInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori(ends(0).Trim, startError))
+            r.endAddress = CUInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori(ends(1).Trim, endError))
+            If startError OrElse endError OrElse r.endAddress < r.startAddress Then errore = True : Continue For
+            ranges.Add(r)
+        Next
+        Return ranges
+    End Function
+
     ''' <summary>The ELF file of name elfName: ELF\elfName.ELF in the devices' folder (the one holding the device's .DEV folder).</summary>
     Public Function GetElfFullPath(ByVal elfName As String) As String
         Dim devicesFolder As String = IO.Path.GetDirectoryName(IO.Path.GetDirectoryName(DeviceFileName))

@@ -29,7 +29,7 @@ Partial Friend Class frmDeviceEditor
 
     ''' <summary>The window's and the panels' handlers run (True) or stand still while the code fills the controls.</summary>
     Public Sub SetEventsEnabled(ByVal enabled As Boolean)
-        EventiAbilitati = enabled
+        StartupModule.ApplicationReady = enabled
         CommonModule1.vLockSuMod = Not enabled
     End Sub
 
