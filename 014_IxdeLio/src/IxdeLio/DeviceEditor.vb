@@ -15,13 +15,13 @@ Partial Friend Class frmDeviceEditor
 		ToolTip1.Hide(tb)
 	End Sub
 	
-	Private Sub DeviceEditor_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs)
+	Private Sub DeviceEditor_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
 		SendDebugMessage(3, "STARTCLOSING" & Str(My.Computer.Clock.TickCount / 1000))
 		
 		' Keep the incoming Cancel value so that a cancel set before this handler still holds when
 		' the user agrees to close.
 		Dim IsChangedOrig As Boolean = e.Cancel
-		If Not ConfirmAbandonDevice() Then
+		If Not ChiusuraProgetto() Then
 			e.Cancel = True
 			' Clearing the exit request stops an application-wide exit from going on once the user
 			' keeps the device open.
@@ -32,7 +32,7 @@ Partial Friend Class frmDeviceEditor
 		SendDebugMessage(3, "ENDCLOSING" & Str(My.Computer.Clock.TickCount / 1000))
 	End Sub
 
-	Private Sub DeviceEditor_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs)
+	Private Sub DeviceEditor_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
 		SendDebugMessage(3, "STARTCLOSED" & Str(My.Computer.Clock.TickCount / 1000))
 		EditorControl.SetDeviceEditorOpen(False)
 

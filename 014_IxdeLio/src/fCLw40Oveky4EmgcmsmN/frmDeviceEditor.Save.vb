@@ -2,7 +2,7 @@ Namespace fCLw40Oveky4EmgcmsmN
 ''' <summary>
 ''' Save: the device's data set written back into its file (device extern_shared_IndiceDevice of the
 ''' list) through the device list, after which the editor ends with ReloadList so the list reads it
-''' again; and the question asked when the window closes with changes.
+''' again; and the question ChiusuraProgetto asks when the window closes with changes.
 ''' </summary>
 Partial Friend Class frmDeviceEditor
 
@@ -25,12 +25,6 @@ Partial Friend Class frmDeviceEditor
         Dim answer As MsgBoxResult = MsgBox(GetLangItem(Me.Name, "BUTTON_CMD2") & "?", MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Question, Text)
         If answer = MsgBoxResult.Yes AndAlso Not SaveProject(False, CurrentSaveProjectType) Then Return MsgBoxResult.Cancel
         Return answer
-    End Function
-
-    ''' <summary>The window may close: nothing unsaved, or the user answered the question.</summary>
-    Public Function ConfirmAbandonDevice() As Boolean
-        If Not (DeviceDataSet.HasChanges() OrElse HasPendingModifications()) Then Return True
-        Return AskSaveProject() <> MsgBoxResult.Cancel
     End Function
 
 End Class
