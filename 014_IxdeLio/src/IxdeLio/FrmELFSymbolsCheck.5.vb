@@ -64,7 +64,7 @@ Partial Public Class FrmELFSymbolsCheck
             ' Collects the per-language names, descriptions and ASAPName. If they are all empty,
             ' or the user answers No, they are all overwritten with the new name. A Yes leaves
             ' them as they are here.
-            For i As Integer = 0 To Progetto.UltimaLingua
+            For i As Integer = 0 To SharedVars.extern_UltimoIndicelingua
                 If row.Table.Columns.Contains("VarNameL" & Trim(Str(i))) Then tmpvalue &= CStr(CurrentTableGrid.CurrentRow.Cells("VarNameL" & Trim(Str(i))).Value)
                 If row.Table.Columns.Contains("DescL" & Trim(Str(i))) Then tmpvalue &= CStr(CurrentTableGrid.CurrentRow.Cells("DescL" & Trim(Str(i))).Value)
                 If row.Table.Columns.Contains("ASAPName") Then tmpvalue &= CStr(CurrentTableGrid.CurrentRow.Cells("ASAPName").Value)
@@ -73,12 +73,12 @@ Partial Public Class FrmELFSymbolsCheck
             Dim DoNonUpdateAll As Boolean = False
             If tmpvalue <> "" Then
                 Dim items_auto(-1) As String
-                If ECTBox.CustomMsgBox(TonalitaFrasi.TitoloDomanda, TonalitaFrasi.RinominareCampiCheContenganoVar, TabCorrente.TitoloFinestra, MsgBoxStyle.YesNo, 82, items_auto) = MsgBoxResult.No Then DoNonUpdateAll = True
+                If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 82, items_auto) = MsgBoxResult.No Then DoNonUpdateAll = True
             Else
                 DoNonUpdateAll = True
             End If
             If DoNonUpdateAll = True Then
-                For i As Integer = 0 To Progetto.UltimaLingua
+                For i As Integer = 0 To SharedVars.extern_UltimoIndicelingua
                     If row.Table.Columns.Contains("VarNameL" & Trim(Str(i))) Then row("VarNameL" & Trim(Str(i))) = NewName.Text
                     If row.Table.Columns.Contains("DescL" & Trim(Str(i))) Then row("DescL" & Trim(Str(i))) = NewName.Text
                     If row.Table.Columns.Contains("ASAPName") Then row("ASAPName") = NewName.Text

@@ -53,7 +53,7 @@ Partial Public Class FrmELFSymbolsCheck
         If ArrayPortionScrollbar.Enabled Then
             ' Str puts a leading space before positive numbers, hence Trim. For example, a portion
             ' size of 100 at scroll value 3 shows "300".
-            SizeLab.Text = Trim(Str(GlobalModule.ArrayPortionSize * ArrayPortionScrollbar.Value))
+            SizeLab.Text = Trim(Str(globale.ELFVarSize * ArrayPortionScrollbar.Value))
             SistemaAspettoArrayPortionScrollBarESize()
         End If
 

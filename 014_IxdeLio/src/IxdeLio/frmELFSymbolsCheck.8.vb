@@ -133,7 +133,7 @@ SharedVars.MyAlterParameter, SharedVars.extern_UserName,
         ' closes.
         Me.Visible = False
 
-        lista.ShowDialog(MessageParentForm)
+        lista.ShowDialog(SharedVars.CurrentForm)
 
         Me.Visible = True
 
@@ -175,7 +175,7 @@ SharedVars.MyAlterParameter, SharedVars.extern_UserName,
         Dim Risposta As Boolean
 
         If lista.My_Record IsNot Nothing Then
-            Trace("aggiunta N - inizio", True)
+            CalneZa.MessageModule.WriteLog("aggiunta N - inizio", True)
 
 
             Cursor.Current = Cursors.WaitCursor
@@ -290,7 +290,7 @@ SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                         Case Else
                     End Select
 
-                    ELF_file.Naviga2(nome, includepuntatore, MaxListLevel, nirvsvsear, astring, nrv)
+                    ElfClassObject.Naviga2(nome, includepuntatore, MaxListLevel, nirvsvsear, astring, nrv)
 
                     ' Element size is recomputed only when Naviga2 filled NewName, otherwise it
                     ' stays at Size. Example: byteSize 2 with ArrayElementsCount 10 gives 20.
@@ -364,7 +364,7 @@ SharedVars.MyAlterParameter, SharedVars.extern_UserName,
             lista.Dispose()
 
             AggiornaUIDaDatabase(False)
-            Trace("aggiunta N - fine", False)
+            CalneZa.MessageModule.WriteLog("aggiunta N - fine", False)
         Else
             lista.Dispose()
 
