@@ -21,7 +21,7 @@ Partial Public Class FrmELFSymbolsCheck
     ' Exit immediato: non effettua il commit ma esegue due semplici verifiche per vedere se ci sono modifiche in corso e se ci sono 
     ' chiede se salvare
     ' Parte eseguito alla chiusura della form con la X
-    Private Sub frmELFSymbolsCheck_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs)
+    Private Sub frmELFSymbolsCheck_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         Dim ToCheck As DataTable
         CurrentTableGrid.Enabled = False
         ToCheck = CurrentTable.GetChanges
@@ -50,13 +50,13 @@ Partial Public Class FrmELFSymbolsCheck
 
         MyBase.Dispose()
     End Sub
-    Private Sub frmELFSymbolsCheck_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs)
+    Private Sub frmELFSymbolsCheck_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' 20080724
         CommonForms.u7m9xa00ThIPqItsxYvl.eVf06I3vy53("ValidationList", CurrentTableGrid)
     End Sub
 
     ' Parte eseguito alla pressione di un tasto
-    Private Sub frmELFSymbolsCheck_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub frmELFSymbolsCheck_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         Dim tasto As Short
         Dim shift As Short
 
@@ -70,7 +70,7 @@ Partial Public Class FrmELFSymbolsCheck
     End Sub
 
     ' Parte eseguito all'apertura della Form
-    Private Sub frmELFSymbolsCheck_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub frmELFSymbolsCheck_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim QualeMessaggio As Integer
         Dim OldObjectName As String
 
@@ -78,7 +78,7 @@ Partial Public Class FrmELFSymbolsCheck
         mSk01THFSy0 = True
 
         ' Setta il testo degli oggetti proprietà in base alla lingua del form
-        zD4KtQ0bCA1tnlOjAc3A.iu9aXU0bDg0yYUZ6DdSp.zIx0bHrLRHW(Me, Me.Name)
+        Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, Me.Name, True)
 
         ' This is a one-element array (index 0), not an empty one.
         ReDim HL601R6LOyM(0)
@@ -158,7 +158,7 @@ Partial Public Class FrmELFSymbolsCheck
             KXK01XJAARA.Dock = DockStyle.Fill
 
             ' toolTip
-            GetTipProvided.SetToolTip(NewName, GetLangItem("ToolTip", "PREFIX", Nothing))
+            ToolTip1.SetToolTip(NewName, GetLangItem("ToolTip", "PREFIX", Nothing))
         Else
             ListsTabControl.TabPages.Add("Completa", GetLangItem("frmELFSymbolsCheck", "TAB1", Nothing))
 
@@ -166,7 +166,7 @@ Partial Public Class FrmELFSymbolsCheck
             KXK01XJAARA.Dock = DockStyle.Fill
 
             ' toolTip
-            GetTipProvided.SetToolTip(NewName, GetLangItem("ToolTip", "REGULAREXPRESSION", Nothing))
+            ToolTip1.SetToolTip(NewName, GetLangItem("ToolTip", "REGULAREXPRESSION", Nothing))
         End If
         ' Aggiorna l'interfaccia in base ai dati sul database
         AggiornaUIDaDatabase(False)
