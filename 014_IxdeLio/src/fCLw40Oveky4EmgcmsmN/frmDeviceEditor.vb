@@ -134,9 +134,13 @@ Partial Friend Class frmDeviceEditor
         Carica_Dati_init1_controlli()
         '*****************'
 
-        Main_carica_dati_init1_EFI()
+        Dim ModificationDeviceSettings As Boolean
 
-        Carica_Dati_init1_finale()
+        CaricaDeviceSettings(ModificationDeviceSettings)
+
+        If ModificationDeviceSettings Then AziendaDeviceModified(True)
+
+        RefreshKernelForm()
 
         WriteLog("caricamento - entro in form", False)
 
@@ -146,9 +150,9 @@ Partial Friend Class frmDeviceEditor
 
         '*****************************************************************'
         'inserimento di paramterri grafici'
-        AddFormToArray(Me, Name)
+        SharedVars.CurrentForm = Me
 
-        SetGraphParameters(Me)
+        Traduzione_Form_e_Settaggio_Proprietà_Generali_Form(Me, Name)
 
         ' Appended after the name check, so the title shows the corrected name.
         Text = Text & " " & DeviceDataSet.DataSetName
@@ -197,7 +201,7 @@ Partial Friend Class frmDeviceEditor
         ' True only after every loader has run.
         CheckStart = False
 
-        SettaFlagControlliABS(False)
+        SetEventsEnabled(False)
 
         PrintMemoryMap = False
         PrintMemoryMap_KERNEL1 = False
@@ -325,7 +329,7 @@ Partial Friend Class frmDeviceEditor
         Load_UnderLying_Section()
 
         ''Versione ECU e altre info'
-        Load_ELF_ECU(False)
+        ValorizzaDatiELF()
 
         ControlloMinimiMassimiCalCanali()
 
@@ -336,7 +340,7 @@ Partial Friend Class frmDeviceEditor
         Dim ModifSett As Boolean = False
         ' The line names returned in ECU_i0 and ECU_i1 drive the label and list choices below.
         ' ApplicativoBitrate and KernelBitrate are matched against the bitrate lists further down.
-        SharedVars.ECTDevicesXMLClassObj.Carica_BitRate(DeviceDataSet, ApplicativoBitrate, KernelBitrate, DeviceRowIndex, ECU_i0, ECU_i1, PcToEcuMsgID, EcuToPcMsgID, ModifSett)
+        SharedVars.ECTDevicesXMLClassObj.Carica_BitRate(DeviceDataSet, ApplicativoBitrate, KernelBitrate, New List(Of String), ECU_i0, ECU_i1, PcToEcuMsgID, EcuToPcMsgID, ModifSett)
         If ModifSett = True Then
             AziendaDeviceModified(True)
             FixedInternalNameModified = True
@@ -570,7 +574,7 @@ Partial Friend Class frmDeviceEditor
         EF.UpdateNumber(27, -1)
 
         CheckStart = False
-        SettaFlagControlliABS(False)
+        SetEventsEnabled(False)
 
         ' Any previous ElfClass is disposed before a new one replaces it.
         If UseElf = True Then
@@ -665,7 +669,7 @@ Partial Friend Class frmDeviceEditor
         ' is closed.
         EF.UpdateNumber(100, -1)
         CheckStart = True
-        SettaFlagControlliABS(True)
+        SetEventsEnabled(True)
 
         Cursor.Current = Cursors.Default
 
