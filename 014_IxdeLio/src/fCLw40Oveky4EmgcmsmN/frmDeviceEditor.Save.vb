@@ -20,6 +20,14 @@ Partial Friend Class frmDeviceEditor
         Return True
     End Function
 
+    ''' <summary>The device read again from its file (device extern_shared_IndiceDevice of the list), after the file was moved or rewritten.</summary>
+    Public Sub ReloadDeviceData()
+        Dim device As New DorroLio.ECTDevice(SharedVars, False, extern_shared_IndiceDevice)
+        If Not device.Loaded Then Exit Sub
+        DeviceDataSet = device.DeviceDataSet
+        DeviceFileName = device.DeviceFileName
+    End Sub
+
     ''' <summary>Yes saves, No leaves the changes, Cancel keeps the window open.</summary>
     Public Function AskSaveProject() As MsgBoxResult
         Dim answer As MsgBoxResult = MsgBox(GetLangItem(Me.Name, "BUTTON_CMD2") & "?", MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Question, Text)
