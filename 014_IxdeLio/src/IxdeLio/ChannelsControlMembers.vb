@@ -99,28 +99,9 @@ Partial Public Class ChannelsControl
     ''' <summary>Set while channels take the fields of another (the inheritance dialog is open).</summary>
     Private EREDITARIETA_DALLA_GRIGLIA As Boolean
     Private AvoidSelectedIndexChanged As Boolean
-    ''' <summary>The inheritance source chosen last, offered again.</summary>
-    Private ReadOnly NomiSorgentiEreditarieta As String() = {""}
-
     ''' <summary>The logger fields are offered when the device has its data logger table.</summary>
     Private Function LoggerModificabile() As Boolean
         Return DeviceDataSet.Tables.Contains("TabDatalogger")
-    End Function
-
-    ''' <summary>Which fields of the table are inherited (column Inheritable of the device's table_FieldSettings), as the dialog left them.</summary>
-    Private Sub SalvaImpostazioniCampi(ByVal campi As DataTable, ByVal tabella As String)
-        Dim impostazioni As DataTable = DeviceDataSet.Tables(tabella & "_FieldSettings")
-        For Each campo As DataRow In campi.Rows
-            For Each riga As DataRow In impostazioni.Select("Name='" & CStr(campo("Name")).Replace("'", "''") & "'")
-                If Not Equals(riga("Inheritable"), campo("Inheritable")) Then riga("Inheritable") = campo("Inheritable") : SetChangedflag(True)
-            Next
-        Next
-    End Sub
-
-    Private Function CampoEreditabile(ByVal tabella As String, ByVal colonna As String) As Boolean
-        If Not DeviceDataSet.Tables.Contains(tabella & "_FieldSettings") Then Return False
-        Dim righe As DataRow() = DeviceDataSet.Tables(tabella & "_FieldSettings").Select("Name='" & colonna.Replace("'", "''") & "'")
-        Return righe.Length > 0 AndAlso StringaNonNull(righe(0), "Inheritable") = "True"
     End Function
 
     ''' <summary>With an ELF, the channel's address, size and sign taken again from its ELF variable; aggiornati tells whether that changed it.</summary>

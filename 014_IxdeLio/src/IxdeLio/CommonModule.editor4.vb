@@ -134,5 +134,24 @@ Partial Module CommonModule
         Return If(testo = "", colonna, testo)
     End Function
 
+    ''' <summary>The inheritance source chosen last, offered again.</summary>
+    Public ReadOnly NomiSorgentiEreditarieta As String() = {""}
+
+    ''' <summary>Which fields of the table are inherited (column Inheritable of the device's table_FieldSettings), as the dialog left them.</summary>
+    Public Sub SalvaImpostazioniCampi(ByVal campi As DataTable, ByVal tabella As String)
+        Dim impostazioni As DataTable = DeviceDataSet.Tables(tabella & "_FieldSettings")
+        For Each campo As DataRow In campi.Rows
+            For Each riga As DataRow In impostazioni.Select("Name='" & CStr(campo("Name")).Replace("'", "''") & "'")
+                If Not Equals(riga("Inheritable"), campo("Inheritable")) Then riga("Inheritable") = campo("Inheritable") : SetChangedflag(True)
+            Next
+        Next
+    End Sub
+
+    Public Function CampoEreditabile(ByVal tabella As String, ByVal colonna As String) As Boolean
+        If Not DeviceDataSet.Tables.Contains(tabella & "_FieldSettings") Then Return False
+        Dim righe As DataRow() = DeviceDataSet.Tables(tabella & "_FieldSettings").Select("Name='" & colonna.Replace("'", "''") & "'")
+        Return righe.Length > 0 AndAlso StringaNonNull(righe(0), "Inheritable") = "True"
+    End Function
+
 End Module
 End Namespace

@@ -23,11 +23,11 @@ Public Class VirtualChannelsControl
 
         ' Aggiungere le eventuali istruzioni di inizializzazione dopo la chiamata a InitializeComponent().
         ' change the height of rows in the data view
-        VIRTUALCHANNELS_ALL.RowTemplate.Height = MY_DATAGRANDVIEW_ROWHEIGHT
+        VIRTUALCHANNELS_ALL.RowTemplate.Height = AltezzaRigaDgv
 
         ' Add delegate to control itself and handle events.
-        AddHandler RICERCATO_VirtualChannel.Control.PreviewKeyDown, AddressOf PERFORM_PREVIEWKEYDOWN
-        RICERCATO_VirtualChannel.ToolTipText = MY_SEARCHFIELD_TOOLTIP_TEXT
+        AddHandler RICERCATO_VirtualChannel.Control.PreviewKeyDown, AddressOf Ricerca_PreviewKeyDown
+        RICERCATO_VirtualChannel.ToolTipText = RicercaToolTipText
 
         ' Create the context menus.
         INIT_CONTEXT_MENUS(Me)
@@ -42,7 +42,7 @@ Public Class VirtualChannelsControl
         cerca.ToolTipText = GetLangItem("frmDeviceEditor", "TXT35", Nothing)
 
         ' Initialize the layout of the properties control.
-        Me.VirtualChannelsBar.Init(GetLangItem("frmDeviceEditor", "LABEL_CH_PROPERTYMAINBAND", Nothing), 1.0F, LINGUA_EXPLORERBAR_DLL)
+        Me.VirtualChannelsBar.Init(GetLangItem("frmDeviceEditor", "LABEL_CH_PROPERTYMAINBAND", Nothing), 1.0F, MenuTableCurrentLanguageAsDictionary(SharedVars.ApplicationMenu, "frmDeviceEditor", SharedVars.Extern_LinguaSel))
 
         ' Add the property groups and items to the properties control.
         Dim MainPropertyGroupsDictionary As New Dictionary(Of Integer, ValnoTix.Types.propertyGroup)
@@ -58,7 +58,7 @@ Public Class VirtualChannelsControl
         ' language, the same suffix the search builds.
         NamesPropertyItemsDictionary.Add(15, New ValnoTix.Types.propertyItem("VarNameL" & Trim(Str(SharedVars.extern_Selected_Language)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
         NamesPropertyItemsDictionary.Add(16, New ValnoTix.Types.propertyItem("DescL" & Trim(Str(SharedVars.extern_Selected_Language)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, "", Nothing, True, True, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
-        NamesPropertyItemsDictionary.Add(17, New ValnoTix.Types.propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, "", Nothing, True, MY_ENABLE_ASAP3, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
+        NamesPropertyItemsDictionary.Add(17, New ValnoTix.Types.propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.LABEL, Nothing, "", Nothing, True, Asap3Abilitato, System.Drawing.Color.Empty, System.Drawing.Color.Empty, -1, Double.NaN, Double.NaN, "", False))
 
         MainPropertyGroupsDictionary.Add(1, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NAMESPROPERTYGROUP", Nothing), NamesPropertyItemsDictionary, True, True))
 
@@ -102,7 +102,7 @@ Public Class VirtualChannelsControl
 
         Dim NotesPropertyItemsDictionary As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
         'create multiline textbox
-        Dim t2 As New ValnoTix.MultiLineTextBox(LINGUA_EXPLORERBAR_DLL)
+        Dim t2 As New ValnoTix.MultiLineTextBox(MenuTableCurrentLanguageAsDictionary(SharedVars.ApplicationMenu, "frmDeviceEditor", SharedVars.Extern_LinguaSel))
         t2.Name = "Notes"
         t2.Font = New System.Drawing.Font(t2.Font.FontFamily, t2.Font.Size * VirtualChannelsBar.FontScale)
         ' The notes height follows the scaled font. For example, a 9pt font gives 90.
@@ -148,7 +148,7 @@ Public Class VirtualChannelsControl
         Dim trovato_errore_vasco As Boolean = False
 
         ' Variables to hold current record indexes in current table.
-        Dim INDICE_RECORD_CORRENTE As Integer = INDICE_RECORD_CANALE_VIRTUALE_CORRENTE()
+        Dim INDICE_RECORD_CORRENTE As Integer = IndiceRecordCanaleVirtualeCorrenteBase0
 
         ' Try to retrieve the propertyItem that will handle the event.
         Select Case ItemPropertyID
@@ -188,7 +188,7 @@ Public Class VirtualChannelsControl
                             Select Case ItemProperty.Name
                                 Case "Notes"
                                     Dim VALORE As String = CStr(EventItemProperty)
-                                    OBJECT_SetField(DeviceDataSet.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE), ItemProperty.Name, VALORE, True, colore, trovato_errore_vasco, False, False)
+                                    InserisciValoreNelRecord(DeviceDataSet.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE), ItemProperty.Name, VALORE, True, colore, trovato_errore_vasco, False, False)
 
                                 Case "VirtualChannel_ScalingID"
 
@@ -205,7 +205,7 @@ Public Class VirtualChannelsControl
                                             ' by the lookup, and is then written back to the row.
                                             Dim codiceScalatura As String = StringModule.StringaNonNull(DeviceDataSet.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE), "VirtualChannel_ScalingID")
                                             Search_Scaling_Code(codiceScalatura)
-                                            OBJECT_SetField(DeviceDataSet.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE), ItemProperty.Name, codiceScalatura, True, colore, trovato_errore_vasco, False, False)
+                                            InserisciValoreNelRecord(DeviceDataSet.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE), ItemProperty.Name, codiceScalatura, True, colore, trovato_errore_vasco, False, False)
                                         End If
                                     End If
 
@@ -233,7 +233,7 @@ Public Class VirtualChannelsControl
                             ' The bar shows the new text only when OBJECT_SetField accepts the
                             ' value. Graph limits are reformatted first with
                             ' NUM_to_STRINGA_decimali_significativi using 10 and ".".
-                            If OBJECT_SetField(DeviceDataSet.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE), ItemProperty.Name, VALORE, True, colore, trovato_errore_vasco, False, False) = True Then
+                            If InserisciValoreNelRecord(DeviceDataSet.Tables("VirtualChannels").Rows(INDICE_RECORD_CORRENTE), ItemProperty.Name, VALORE, True, colore, trovato_errore_vasco, False, False) = True Then
 
                                 Select Case ItemProperty.Name
 
@@ -251,7 +251,7 @@ Public Class VirtualChannelsControl
 
                             ' When editing is disabled, checkbox changes return before the common
                             ' refresh and the final Record_Corrente.
-                            If Not MODIFICHE_ABILITATE Then Return
+                            If Not ModificaAbilitata Then Return
 
                             ' The row is written only when the checkbox value really differs from
                             ' the stored one.
@@ -327,10 +327,10 @@ Public Class VirtualChannelsControl
         If PERMETTI_CARICA_TABELLE_ Then
             frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageScalings")
 
-            For I As Integer = 0 To WHICH_SHEET().ScalingsNavigator.BindingSource.Count - 1
-                Dim RiferimentoRecordBase_ As System.Data.DataRow = CType(WHICH_SHEET().ScalingsNavigator.BindingSource.List(I), System.Data.DataRowView).Row
+            For I As Integer = 0 To GetScalingsControl().ScalingsNavigator.BindingSource.Count - 1
+                Dim RiferimentoRecordBase_ As System.Data.DataRow = CType(GetScalingsControl().ScalingsNavigator.BindingSource.List(I), System.Data.DataRowView).Row
                 If CStr(RiferimentoRecordBase_("ID")) = LEGGI_CAMPO_STRINGA(DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0), "VirtualChannel_ScalingID") Then
-                    WHICH_SHEET().ScalingsNavigator.BindingSource.Position = I
+                    GetScalingsControl().ScalingsNavigator.BindingSource.Position = I
                     Exit For
                 End If
             Next
@@ -344,7 +344,7 @@ Public Class VirtualChannelsControl
             frmDeviceEditor.AutomaticValidationIsEnabled.Checked = VABUONOQUESTO
         End If
 
-        Dim INDICE_RECORD_CHE_SICURAMENTE_C_È_ As Integer = INDICE_RECORD_CANALE_VIRTUALE_CORRENTE()
+        Dim INDICE_RECORD_CHE_SICURAMENTE_C_È_ As Integer = IndiceRecordCanaleVirtualeCorrenteBase0
         Select_and_Scroll_first_Row(VIRTUALCHANNELS_ALL)
 
         EXPLORERBARBASE_GRID().Visible = False
@@ -520,7 +520,7 @@ Public Class VirtualChannelsControl
         Dim OK_leggiCONTROLLO As Boolean
 
         If Not ApertaQualcheFinestra Then
-            OnLostFocusCanDati(ctrl, IndiceRecordCanaleVirtualeCorrenteBase0, "VirtualChannels")
+            CommonModule1.TextBoxLostFocusHandler(ctrl, IndiceRecordCanaleVirtualeCorrenteBase0, "VirtualChannels")
             If Not (IndiceRecordCanaleVirtualeCorrenteBase0 < 0) Then
                 CONTROLLA_SCALATURE_from_Obj(ModalitaAvanzata, DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0), DeviceDataSet, OK_leggiCONTROLLO)
                 If OK_leggiCONTROLLO Then Record_Corrente(IndiceRecordCanaleVirtualeCorrenteBase0, False)
@@ -536,7 +536,7 @@ Public Class VirtualChannelsControl
 
         If Not ApertaQualcheFinestra Then
             If e.KeyCode = Keys.Return Then
-                OnKeyDownCanDati(ctrl, e, IndiceRecordCanaleVirtualeCorrenteBase0, "VirtualChannels")
+                CommonModule1.TextBoxKeyDownHandler(ctrl, e, IndiceRecordCanaleVirtualeCorrenteBase0, "VirtualChannels")
                 If Not (IndiceRecordCanaleVirtualeCorrenteBase0 < 0) Then
                     CONTROLLA_SCALATURE_from_Obj(ModalitaAvanzata, DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0), DeviceDataSet, OK_leggiCONTROLLO)
                     If OK_leggiCONTROLLO Then Record_Corrente(IndiceRecordCanaleVirtualeCorrenteBase0, False)
@@ -547,13 +547,13 @@ Public Class VirtualChannelsControl
 
     Private Sub CanDatiKeyDown(ByVal sender As Object, e As KeyEventArgs)
 
-        If Not ApertaQualcheFinestra Then OnKeyDownCanDati(CType(sender, TextBox), e, IndiceRecordCanaleVirtualeCorrenteBase0, "VirtualChannels")
+        If Not ApertaQualcheFinestra Then CommonModule1.TextBoxKeyDownHandler(CType(sender, TextBox), e, IndiceRecordCanaleVirtualeCorrenteBase0, "VirtualChannels")
 
     End Sub
 
     Private Sub CanDatiTextLostFocus(ByVal sender As Object, ByVal e As EventArgs)
 
-        If Not ApertaQualcheFinestra Then OnLostFocusCanDati(CType(sender, TextBox), IndiceRecordCanaleVirtualeCorrenteBase0, "VirtualChannels")
+        If Not ApertaQualcheFinestra Then CommonModule1.TextBoxLostFocusHandler(CType(sender, TextBox), IndiceRecordCanaleVirtualeCorrenteBase0, "VirtualChannels")
 
     End Sub
 
@@ -581,7 +581,7 @@ Public Class VirtualChannelsControl
         Dim ds As DataSet
         Dim percorso As String
         Dim trovatodefault As Boolean = False
-        percorso = SHARED_DATA.Carica_Settaggi(REMOTE_DEVICE_MANAGER, ALTER_DEVICE_MODE, SETTINGS_APP_NAME, "LoadExtraVariablesDevice", "Directory", trovatodefault)
+        percorso = SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "LoadExtraVariablesDevice", "Directory", trovatodefault)
 
         If percorso = "" Then
             ' With no remembered folder, the DEVICE folder under the data directory is used.
@@ -596,7 +596,7 @@ Public Class VirtualChannelsControl
             ' The dialog repeats until the user cancels or picks a readable device file with a
             ' VirtualChannels table that has ID and Formula columns. The filter argument reduces
             ' ".XML" to "XML".
-            TEMP_Result = DialogModule.ApriFile(DEVICE_EDITOR_FORM, DATASETS_,
+            TEMP_Result = DialogModule.ApriFile(frmDeviceEditor, DATASETS_,
             TESTO_DIALOGO("OPEN_DEV_TITLE", "STANDARD_OPEN"), "", Replace(".XML", ".", "", 1, -1, CompareMethod.Binary), percorso, "", False)
 
             If TEMP_Result = False Then Exit Sub
@@ -605,10 +605,10 @@ Public Class VirtualChannelsControl
             If UCase(DATASETS_(0)) <> "" Then
                 ' The device currently loaded is refused with a case-insensitive path comparison,
                 ' and the dialog opens again.
-                If UCase(DATASETS_(0)) <> UCase(SHARED_DATA.GetDevice_PathAndCompleteName(MY_DEVICE_FILE_NAME_WITHOUT_PATH)) Then
+                If UCase(DATASETS_(0)) <> UCase(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(MY_DEVICE_FILE_NAME_WITHOUT_PATH)) Then
                     ds = New DataSet
 
-                    If SHARED_DATA.MyReadXML_general(REMOTE_DEVICE_MANAGER, ALTER_DEVICE_MODE, ds, DATASETS_(0), flagLettura, fileNonAmmesso) Then 'BUONO
+                    If SharedVars.ECTDevicesXMLClassObj.MyReadXML_general(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, ds, DATASETS_(0), flagLettura, fileNonAmmesso) Then 'BUONO
                         ' A file the reader flags as not admitted ends the whole import. This
                         ' differs from an unreadable file, which only reopens the dialog.
                         If fileNonAmmesso Then
@@ -621,7 +621,7 @@ Public Class VirtualChannelsControl
                                 trovatodefault = False
                                 ' The folder is remembered only after a valid file is chosen, so
                                 ' the next import starts there.
-                                SHARED_DATA.Salva_Settaggi(REMOTE_DEVICE_MANAGER, ALTER_DEVICE_MODE, SETTINGS_APP_NAME, "LoadExtraVariablesDevice", "Directory", CalneZa.FileModule.GetPath(DATASETS_(0)), trovatodefault, False)
+                                SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "LoadExtraVariablesDevice", "Directory", CalneZa.FileModule.GetPath(DATASETS_(0)), trovatodefault, False)
                                 Exit Do
                             End If
                         End If
@@ -1021,7 +1021,7 @@ Public Class VirtualChannelsControl
     End Sub
 
     Private Sub DeviceEditorLoading(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim INDICE_RECORD_CHE_SICURAMENTE_C_È_ As Integer = INDICE_RECORD_CANALE_VIRTUALE_CORRENTE()
+        Dim INDICE_RECORD_CHE_SICURAMENTE_C_È_ As Integer = IndiceRecordCanaleVirtualeCorrenteBase0
 
         Select_and_Scroll_first_Row(VIRTUALCHANNELS_ALL)
         Me.Visible = False
@@ -1319,10 +1319,10 @@ Public Class VirtualChannelsControl
         frm.Text = GetLangItem("frmDeviceEditor", "LISTTITLE_SOURCE", Nothing)
 
         frm.My_FieldList = New DataTable()
-        frm.My_FieldList = FIELD_SETTINGS_DATASET.Tables("VirtualChannels_FieldSettings").Copy()
+        frm.My_FieldList = DeviceDataSet.Tables("VirtualChannels_FieldSettings").Copy()
         frm.My_FieldList.Columns.Add("TranslatedName", System.Type.GetType("System.String"))
         For Each campo As DataRow In frm.My_FieldList.Rows
-            campo("TranslatedName") = TRADUCI_NOME_CAMPO("VirtualChannels", CStr(campo("Name")))
+            campo("TranslatedName") = NomeCampoTradotto("VirtualChannels", CStr(campo("Name")))
         Next
 
         ' Min and Max cannot be inherited.
@@ -1367,24 +1367,24 @@ Public Class VirtualChannelsControl
         frm.My_ColumnNameToSort = "ID"
         frm.My_ColumnNamesToShowInTheVariableList = New String(0, 1) {}
         frm.My_ColumnNamesToShowInTheVariableList(0, 0) = "ID"
-        frm.My_ColumnNamesToShowInTheVariableList(0, 1) = TRADUCI_NOME_CAMPO("VirtualChannels", "ID")
-        frm.My_SourceName = INHERIT_SOURCE_NAMES(0)
+        frm.My_ColumnNamesToShowInTheVariableList(0, 1) = NomeCampoTradotto("VirtualChannels", "ID")
+        frm.My_SourceName = NomiSorgentiEreditarieta(0)
         frm.CaricaValoriEreditari()
 
         ' The modal flag is saved and restored around the dialog, so nested callers keep their own
         ' state.
-        statoDialogo = DIALOGO_MODALE_APERTO
-        DIALOGO_MODALE_APERTO = True
-        frm.ShowDialog(DEVICE_EDITOR_FORM)
-        DIALOGO_MODALE_APERTO = statoDialogo
+        statoDialogo = SharedVars.extern_DialogIsActive
+        SharedVars.extern_DialogIsActive = True
+        frm.ShowDialog(frmDeviceEditor)
+        SharedVars.extern_DialogIsActive = statoDialogo
 
-        If frm.My_SourceName <> "" Then INHERIT_SOURCE_NAMES(0) = frm.My_SourceName
+        If frm.My_SourceName <> "" Then NomiSorgentiEreditarieta(0) = frm.My_SourceName
 
         Dim filtroRecord As String
         If frm.My_Record IsNot Nothing Then
             ' The field list the user edited is saved first. A column is copied only if it appears
             ' in that list and CAMPO_EREDITABILE accepts it.
-            SALVA_IMPOSTAZIONI_CAMPI(frm.My_FieldList, "VirtualChannels")
+            SalvaImpostazioniCampi(frm.My_FieldList, "VirtualChannels")
             filtroRecord = "(ID = '" & CStr(frm.My_Record(0)("ID")).Replace("'", "''") & "')"
             righeOrigine = DeviceDataSet.Tables("VirtualChannels").Select(filtroRecord)
             ' The source ID must resolve to exactly one row, otherwise nothing is copied.
@@ -1412,7 +1412,7 @@ Public Class VirtualChannelsControl
                             Exit For
                         End If
                     Next
-                    If campoTrovato And CAMPO_EREDITABILE("VirtualChannels", colonna.ColumnName) Then
+                    If campoTrovato And CampoEreditabile("VirtualChannels", colonna.ColumnName) Then
                         DeviceDataSet.Tables("VirtualChannels").Rows(rigaDestinazione)(colonna) = righeOrigine(0)(colonna)
                     End If
                 Next
