@@ -306,7 +306,7 @@ Public Class TypesControl
         ' If the file already exists, Yes overwrites it, Cancel aborts and any other answer asks
         ' for a name again.
         Do
-            If SalvaFile(frmDeviceEditor, nomefile, TraduciTestoAlternativo("SAVE_MIXEDDES_TITLE", "STANDARD_SAVE"), "", extention, Filtro, "", False) Then
+            If SalvaFile(frmDeviceEditor, nomefile, Determina_titolo_filedialog(SharedVars, "SAVE_MIXEDDES_TITLE", "STANDARD_SAVE"), "", extention, Filtro, "", False) Then
                 If File.Exists(nomefile) Then
                     Dim messaggio() As String = {vbCrLf & nomefile}
                     Select Case Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNoCancel, 25, messaggio)

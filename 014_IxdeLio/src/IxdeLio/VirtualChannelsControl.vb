@@ -329,7 +329,7 @@ Public Class VirtualChannelsControl
 
             For I As Integer = 0 To GetScalingsControl().ScalingsNavigator.BindingSource.Count - 1
                 Dim RiferimentoRecordBase_ As System.Data.DataRow = CType(GetScalingsControl().ScalingsNavigator.BindingSource.List(I), System.Data.DataRowView).Row
-                If CStr(RiferimentoRecordBase_("ID")) = LEGGI_CAMPO_STRINGA(DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0), "VirtualChannel_ScalingID") Then
+                If CStr(RiferimentoRecordBase_("ID")) = StringModule.StringaNonNull(DeviceDataSet.Tables("VirtualChannels").Rows(IndiceRecordCanaleVirtualeCorrenteBase0), "VirtualChannel_ScalingID") Then
                     GetScalingsControl().ScalingsNavigator.BindingSource.Position = I
                     Exit For
                 End If
@@ -428,7 +428,7 @@ Public Class VirtualChannelsControl
                 ' The field values are upper-cased before each Like test to match this upper-cased
                 ' pattern. A row matches if its ID, its localized name or its localized
                 ' description fits the pattern.
-                qwer = Converti_in_ricerca_avanzata(UCase(Trim(RICERCATO_VirtualChannel.Text)))
+                qwer = LikeStringWildcardsPlain(UCase(Trim(RICERCATO_VirtualChannel.Text)))
                 ' The loop counter is the public current-record field itself, so it holds scan
                 ' positions until it is restored after the wrapped pass. Nothing between here and
                 ' that restore may read it as the current record.
@@ -597,7 +597,7 @@ Public Class VirtualChannelsControl
             ' VirtualChannels table that has ID and Formula columns. The filter argument reduces
             ' ".XML" to "XML".
             TEMP_Result = DialogModule.ApriFile(frmDeviceEditor, DATASETS_,
-            TESTO_DIALOGO("OPEN_DEV_TITLE", "STANDARD_OPEN"), "", Replace(".XML", ".", "", 1, -1, CompareMethod.Binary), percorso, "", False)
+            Determina_titolo_filedialog(SharedVars, "OPEN_DEV_TITLE", "STANDARD_OPEN"), "", Replace(".XML", ".", "", 1, -1, CompareMethod.Binary), percorso, "", False)
 
             If TEMP_Result = False Then Exit Sub
 
@@ -605,7 +605,7 @@ Public Class VirtualChannelsControl
             If UCase(DATASETS_(0)) <> "" Then
                 ' The device currently loaded is refused with a case-insensitive path comparison,
                 ' and the dialog opens again.
-                If UCase(DATASETS_(0)) <> UCase(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(MY_DEVICE_FILE_NAME_WITHOUT_PATH)) Then
+                If UCase(DATASETS_(0)) <> UCase(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice)) Then
                     ds = New DataSet
 
                     If SharedVars.ECTDevicesXMLClassObj.MyReadXML_general(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, ds, DATASETS_(0), flagLettura, fileNonAmmesso) Then 'BUONO
@@ -1145,7 +1145,7 @@ Public Class VirtualChannelsControl
         UltimaRiga = DeviceDataSet.Tables("VirtualChannels").Rows.Count + CInt(Val(risposta)) - 1
 
         For contatore As Integer = 1 To CInt(Val(risposta))
-            Dim nuovoIndice As Integer = AGGIUNGI_CANALE_VIRTUALE(DeviceDataSet.Tables("VirtualChannels"), "", "", "", "", "", 1, 1, "", "", 0, 0.0, "", 0, 1, False, 0, True, "", False, False, False, False)
+            Dim nuovoIndice As Integer = ChannelsFunctions.NewRowChannels(DeviceDataSet.Tables("VirtualChannels"), "", "", "", "", "", 1, 1, "", "", 0, 0.0, "", 0, 1, False, 0, True, "", False, False, False, False)
         Next
 
         ' Inheritance is offered only when at least one channel existed before this add, so there
@@ -1239,7 +1239,7 @@ Public Class VirtualChannelsControl
             IMPOSTA_EDITA_TABELLE(vecchioStatoEdita)
             SetChangedflag(True)
             DIM_REALE_TABELLEBase()
-            AGGIORNA_ELENCO_CANALI()
+            Carica_RIGHE_DATAGRAND_ORDINABILE(VIRTUALCHANNELS_ALL)
             seleziona_dimensioni_datagrand_3colonne_sinistra()
             SetChangedflag(True)
             DIM_REALE_TABELLEBase()

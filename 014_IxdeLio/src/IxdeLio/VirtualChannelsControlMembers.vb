@@ -38,6 +38,12 @@ Partial Public Class VirtualChannelsControl
         Next
     End Sub
 
+    ''' <summary>The virtual channel at indice deleted.</summary>
+    Private Sub ELIMINA_CANALE_VIRTUALE(ByVal indice As Integer)
+        Dim tabella As DataTable = DeviceDataSet.Tables("VirtualChannels")
+        If indice >= 0 AndAlso indice < tabella.Rows.Count Then tabella.Rows(indice).Delete() : SetChangedflag(True)
+    End Sub
+
 End Class
 
 Partial Module CommonModule
