@@ -364,7 +364,7 @@ Partial Friend Class frmDeviceEditor
             Else
                 KernelIdBox.ForeColor = Color.Blue
             End If
-            EnablePrgKernelSave()
+            MakeSaveButtonsAvailable(False)
         End If
     End Sub
 
@@ -402,7 +402,7 @@ Partial Friend Class frmDeviceEditor
         KernelIdBox.BackColor = Color.White
         KernelIdBox.ForeColor = Color.Black
         KernelIdBox.Text = DeviceSettingsList(DeviceKey).KernelID
-        EnablePrgKernelSave()
+        MakeSaveButtonsAvailable(False)
     End Sub
 End Class
 End Namespace

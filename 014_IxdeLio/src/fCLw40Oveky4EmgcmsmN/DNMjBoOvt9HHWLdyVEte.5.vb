@@ -282,7 +282,7 @@ Partial Friend Class frmDeviceEditor
 
             Case "CAN", "ETHERNET"
 
-                If ValTollerante_EsaDecSeparatori(MainKernelForm.SkipLine(PrgProgrammingDataset, MainKernelForm.HeaderLinePosition.ApplicationIdPosition)) <> ValTollerante_EsaDecSeparatori((Me.CanIDBaseToEcu_App.Text)) Then
+                If ValTollerante_EsaDecSeparatori(CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT1)) <> ValTollerante_EsaDecSeparatori((Me.CanIDBaseToEcu_App.Text)) Then
                     Me.CanIDBaseToEcu_App.ForeColor = Color.Blue
                 Else
                     Me.CanIDBaseToEcu_App.ForeColor = Color.Black
@@ -331,7 +331,7 @@ Partial Friend Class frmDeviceEditor
 
             Case "K-LINE"
 
-                If ValTollerante_EsaDecSeparatori(MainKernelForm.SkipLine(PrgProgrammingDataset, MainKernelForm.HeaderLinePosition.ApplicationIdPosition)) <> ValTollerante_EsaDecSeparatori((Me.CanIDBaseToEcu_App.Text)) Then
+                If ValTollerante_EsaDecSeparatori(CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT1)) <> ValTollerante_EsaDecSeparatori((Me.CanIDBaseToEcu_App.Text)) Then
                     Me.CanIDBaseToEcu_App.ForeColor = Color.Blue
                 Else
                     Me.CanIDBaseToEcu_App.ForeColor = Color.Black

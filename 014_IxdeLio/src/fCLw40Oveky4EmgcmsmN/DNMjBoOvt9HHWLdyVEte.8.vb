@@ -228,9 +228,9 @@ Namespace fCLw40Oveky4EmgcmsmN
             Dim f As DateTime
             ' If the state has not changed, nothing happens. The ELF file is registered only when
             ' the service is switched on.
-            If AutomaticValidationServiceState = AutomaticValidationIsEnabled.Checked Then Exit Sub
-            AutomaticValidationServiceState = AutomaticValidationIsEnabled.Checked
-            If Not AutomaticValidationServiceState Then Exit Sub
+            If EnableAutomaticValidation = AutomaticValidationIsEnabled.Checked Then Exit Sub
+            EnableAutomaticValidation = AutomaticValidationIsEnabled.Checked
+            If Not EnableAutomaticValidation Then Exit Sub
             Dim sFileELF_Kernel As String = GetELFName(f)
             addAppInFileChangedDictionary(sFileELF_Kernel, False, False, "", True, True)
         End Sub
