@@ -44,15 +44,7 @@ Partial Public Class ArrayContainerControl
             Case 3 'Cuboidi
                 Me.NomeTabella = "CalibrationCuboids"
         End Select
-
-        ' The breakpoint controls of the bands kept: the values and each axis, on this panel's navigator.
-        ValuesBp = BandaBp(ValueBand, "Var_")
-        Bp1 = BandaBp(Bp1Band, "BreakPoint1_")
-        Bp2 = BandaBp(Bp2band, "BreakPoint2_")
-        Bp3 = BandaBp(Bp3Band, "BreakPoint3_")
     End Sub
-
-    Private ValuesBp, Bp1, Bp2, Bp3 As BpControl
 
     ''' <summary>The wait cursor on the grid while a change is carried through the array (InAttesaFalse: the plain one again).</summary>
     Private Sub InAttesaTrue(ByVal griglia As Control)
@@ -62,18 +54,6 @@ Partial Public Class ArrayContainerControl
     Private Sub InAttesaFalse(ByVal griglia As Control)
         griglia.Cursor = Cursors.Default
     End Sub
-
-    ''' <summary>The breakpoint control of a band the panel keeps, its columns under prefisso; Nothing for a band removed.</summary>
-    Private Function BandaBp(ByVal banda As DevComponents.DotNetBar.TabItem, ByVal prefisso As String) As BpControl
-        If Not ArrayTabControl.Tabs.Contains(banda.Name) Then Return Nothing
-        Dim controllo As New BpControl(0, _codTipo, prefisso) With {.Dock = DockStyle.Fill}
-        banda.AttachedControl.Controls.Add(controllo)
-        AddHandler controllo.BPCountChanged, AddressOf ArrayBPXCOUNTChanged
-        AddHandler controllo.BPPrefixStatusChanged, AddressOf ArrayBPPrefixStatusChanged
-        AddHandler controllo.ReloadArrayItemFromBP, AddressOf ReloadArrayItem
-        AddHandler controllo.CheckExportToAsap2, AddressOf CheckExportToAsap2_Method
-        Return controllo
-    End Function
 
     Public Sub TYPES_LIST_SelectedIndexChanged_Code(ByRef TYPES_Code As Integer)
 
@@ -106,32 +86,32 @@ Partial Public Class ArrayContainerControl
                     Select Case _codTipo
                         Case 1 'Curve
                             'riflettere le modifiche anche su bp3
-                            AggiornaVariabiliModificabiliBpArray(Bp1, "BreakPoint1_")
-                            MostraVariabiliModificabili(Bp1)
-                            DataGridVariabili_Utilizzo(Bp1)
+                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.CalibrationArrayRecordset, "BreakPoint1_")
+                            MostraVariabiliModificabili(ArrayGlobals.CalibrationArrayRecordset)
+                            DataGridVariabili_Utilizzo(ArrayGlobals.CalibrationArrayRecordset)
                         Case 2 'Mappe
                             'riflettere le modifiche anche su bp4
-                            AggiornaVariabiliModificabiliBpArray(Bp1, "BreakPoint1_")
-                            MostraVariabiliModificabili(Bp1)
-                            DataGridVariabili_Utilizzo(Bp1)
+                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.BreakPoint1_MapRecordset, "BreakPoint1_")
+                            MostraVariabiliModificabili(ArrayGlobals.BreakPoint1_MapRecordset)
+                            DataGridVariabili_Utilizzo(ArrayGlobals.BreakPoint1_MapRecordset)
                             'riflettere le modifiche anche su bp5
-                            AggiornaVariabiliModificabiliBpArray(Bp2, "BreakPoint2_")
-                            MostraVariabiliModificabili(Bp2)
-                            DataGridVariabili_Utilizzo(Bp2)
+                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.BreakPoint2_MapRecordset, "BreakPoint2_")
+                            MostraVariabiliModificabili(ArrayGlobals.BreakPoint2_MapRecordset)
+                            DataGridVariabili_Utilizzo(ArrayGlobals.BreakPoint2_MapRecordset)
 
                         Case 3 'Cuboidi
                             'riflettere le modifiche anche su bp1
-                            AggiornaVariabiliModificabiliBpArray(Bp1, "BreakPoint1_")
-                            MostraVariabiliModificabili(Bp1)
-                            DataGridVariabili_Utilizzo(Bp1)
+                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.BreakPoint1_CuboidRecordset, "BreakPoint1_")
+                            MostraVariabiliModificabili(ArrayGlobals.BreakPoint1_CuboidRecordset)
+                            DataGridVariabili_Utilizzo(ArrayGlobals.BreakPoint1_CuboidRecordset)
                             'riflettere le modifiche anche su bp2
-                            AggiornaVariabiliModificabiliBpArray(Bp2, "BreakPoint2_")
-                            MostraVariabiliModificabili(Bp2)
-                            DataGridVariabili_Utilizzo(Bp2)
+                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.BreakPoint2_CuboidRecordset, "BreakPoint2_")
+                            MostraVariabiliModificabili(ArrayGlobals.BreakPoint2_CuboidRecordset)
+                            DataGridVariabili_Utilizzo(ArrayGlobals.BreakPoint2_CuboidRecordset)
                             'riflettere le modifiche anche su bp3
-                            AggiornaVariabiliModificabiliBpArray(Bp3, "BreakPoint3_")
-                            MostraVariabiliModificabili(Bp3)
-                            DataGridVariabili_Utilizzo(Bp3)
+                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.BreakPoint3_CuboidRecordset, "BreakPoint3_")
+                            MostraVariabiliModificabili(ArrayGlobals.BreakPoint3_CuboidRecordset)
+                            DataGridVariabili_Utilizzo(ArrayGlobals.BreakPoint3_CuboidRecordset)
                     End Select
 
                     RefreshNavigator()

@@ -86,10 +86,10 @@ Partial Public Class ArrayContainerControl
                                             ' For shape 0 the single recordset is refreshed with
                                             ' the "BreakPoint1_" prefix, and VarTypeChangedField
                                             ' is not called.
-                                            AggiornaVariabiliModificabiliBpArray(Bp1, "BreakPoint1_")
+                                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.VariableArrayRecordset, "BreakPoint1_")
 
-                                            HighlightChangedField(Bp1)
-                                            SpinEditChangedField(Bp1)
+                                            HighlightChangedField(ArrayGlobals.VariableArrayRecordset)
+                                            SpinEditChangedField(ArrayGlobals.VariableArrayRecordset)
                                             ' The size is recalculated only after every recordset
                                             ' for this shape has been refreshed.
                                             RicalcolaSize()
@@ -140,19 +140,19 @@ Partial Public Class ArrayContainerControl
                                             popola_campi_vettore(MyNavigator, Groups)
 
                                             eliminaLinkAGruppo.Enabled = (Groups.SelectedRows.Count > 0)
-                                            AggiornaVariabiliModificabiliBpArray(ValuesBp, "Var_")
+                                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.Var_ArrayRecordset, "Var_")
 
-                                            HighlightChangedField(ValuesBp)
-                                            SpinEditChangedField(ValuesBp)
-                                            VarTypeChangedField(ValuesBp)
+                                            HighlightChangedField(ArrayGlobals.Var_ArrayRecordset)
+                                            SpinEditChangedField(ArrayGlobals.Var_ArrayRecordset)
+                                            VarTypeChangedField(ArrayGlobals.Var_ArrayRecordset)
 
                                             ' Here the breakpoint axis comes from
                                             ' CalibrationArrayRecordset, but it is refreshed with
                                             ' the "BreakPoint1_" prefix.
-                                            AggiornaVariabiliModificabiliBpArray(Bp1, "BreakPoint1_")
+                                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.CalibrationArrayRecordset, "BreakPoint1_")
 
-                                            HighlightChangedField(Bp1)
-                                            SpinEditChangedField(Bp1)
+                                            HighlightChangedField(ArrayGlobals.CalibrationArrayRecordset)
+                                            SpinEditChangedField(ArrayGlobals.CalibrationArrayRecordset)
                                             RicalcolaSize()
                                             ComboTypeChangedField(ArrayGlobals.LoadingCurvesRecordset, DeviceDataSet.Tables("CalibrationCurves"))
 
@@ -169,19 +169,19 @@ Partial Public Class ArrayContainerControl
 
                                             popola_campi_vettore(MyNavigator, Groups)
                                             eliminaLinkAGruppo.Enabled = (Groups.SelectedRows.Count > 0)
-                                            AggiornaVariabiliModificabiliBpArray(ValuesBp, "Var_")
+                                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.Var_MapRecordset, "Var_")
 
-                                            HighlightChangedField(ValuesBp)
-                                            SpinEditChangedField(ValuesBp)
-                                            VarTypeChangedField(ValuesBp)
+                                            HighlightChangedField(ArrayGlobals.Var_MapRecordset)
+                                            SpinEditChangedField(ArrayGlobals.Var_MapRecordset)
+                                            VarTypeChangedField(ArrayGlobals.Var_MapRecordset)
 
-                                            AggiornaVariabiliModificabiliBpArray(Bp1, "BreakPoint1_")
-                                            HighlightChangedField(Bp1)
-                                            SpinEditChangedField(Bp1)
+                                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.BreakPoint1_MapRecordset, "BreakPoint1_")
+                                            HighlightChangedField(ArrayGlobals.BreakPoint1_MapRecordset)
+                                            SpinEditChangedField(ArrayGlobals.BreakPoint1_MapRecordset)
 
-                                            AggiornaVariabiliModificabiliBpArray(Bp2, "BreakPoint2_")
-                                            HighlightChangedField(Bp2)
-                                            SpinEditChangedField(Bp2)
+                                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.BreakPoint2_MapRecordset, "BreakPoint2_")
+                                            HighlightChangedField(ArrayGlobals.BreakPoint2_MapRecordset)
+                                            SpinEditChangedField(ArrayGlobals.BreakPoint2_MapRecordset)
                                             RicalcolaSize()
                                             ComboTypeChangedField(ArrayGlobals.LoadingMapsRecordset, DeviceDataSet.Tables("CalibrationMaps"))
 
@@ -197,23 +197,23 @@ Partial Public Class ArrayContainerControl
 
                                             popola_campi_vettore(MyNavigator, Groups)
                                             eliminaLinkAGruppo.Enabled = (Groups.SelectedRows.Count > 0)
-                                            AggiornaVariabiliModificabiliBpArray(ValuesBp, "Var_")
+                                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.Var_CuboidRecordset, "Var_")
 
-                                            HighlightChangedField(ValuesBp)
-                                            SpinEditChangedField(ValuesBp)
-                                            VarTypeChangedField(ValuesBp)
+                                            HighlightChangedField(ArrayGlobals.Var_CuboidRecordset)
+                                            SpinEditChangedField(ArrayGlobals.Var_CuboidRecordset)
+                                            VarTypeChangedField(ArrayGlobals.Var_CuboidRecordset)
 
-                                            AggiornaVariabiliModificabiliBpArray(Bp1, "BreakPoint1_")
-                                            HighlightChangedField(Bp1)
-                                            SpinEditChangedField(Bp1)
+                                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.BreakPoint1_CuboidRecordset, "BreakPoint1_")
+                                            HighlightChangedField(ArrayGlobals.BreakPoint1_CuboidRecordset)
+                                            SpinEditChangedField(ArrayGlobals.BreakPoint1_CuboidRecordset)
 
-                                            AggiornaVariabiliModificabiliBpArray(Bp2, "BreakPoint2_")
-                                            HighlightChangedField(Bp2)
-                                            SpinEditChangedField(Bp2)
+                                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.BreakPoint2_CuboidRecordset, "BreakPoint2_")
+                                            HighlightChangedField(ArrayGlobals.BreakPoint2_CuboidRecordset)
+                                            SpinEditChangedField(ArrayGlobals.BreakPoint2_CuboidRecordset)
 
-                                            AggiornaVariabiliModificabiliBpArray(Bp3, "BreakPoint3_")
-                                            HighlightChangedField(Bp3)
-                                            SpinEditChangedField(Bp3)
+                                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.BreakPoint3_CuboidRecordset, "BreakPoint3_")
+                                            HighlightChangedField(ArrayGlobals.BreakPoint3_CuboidRecordset)
+                                            SpinEditChangedField(ArrayGlobals.BreakPoint3_CuboidRecordset)
                                             RicalcolaSize()
                                             ComboTypeChangedField(ArrayGlobals.LoadingCuboidsRecordset, DeviceDataSet.Tables("CalibrationCuboids"))
 

@@ -18,6 +18,10 @@ Partial Module ArrayGlobals
         Dim sezione As Byte = If(band = "ValueBand", CByte(0), CByte(Val(band.Substring(2, 1))))
         bp = New BpControl(If(tipo = 0, CByte(3), CByte(0)), sezione, prefisso) With {.Dock = DockStyle.Fill}
         panel.ArrayTabControl.Tabs(band).AttachedControl.Controls.Add(bp)
+        AddHandler bp.BPCountChanged, AddressOf panel.ArrayBPXCOUNTChanged
+        AddHandler bp.BPPrefixStatusChanged, AddressOf panel.ArrayBPPrefixStatusChanged
+        AddHandler bp.ReloadArrayItemFromBP, AddressOf panel.ReloadArrayItem
+        AddHandler bp.CheckExportToAsap2, AddressOf panel.CheckExportToAsap2_Method
         BandControls.Add(tipo & band, bp)
         Return bp
     End Function
