@@ -39,11 +39,11 @@ Partial Friend Class frmDeviceEditor
         ' therefore replaced by the stored value.
         CanIDBaseToPC_App.Text = CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT3)
 
-        UpdateCanIdFields(True)
+        ValidateCanIDApp(True)
 
 
-        UpdateApplicationSettings(True)
-        RefreshCanSummary()
+        TextChanged_App(True)
+        Formattazione()
     End Sub
 
     Private Sub ButtonElfOriented_Click(ByVal e As Object, ByVal m As System.EventArgs) Handles ButtonElfOriented.Click

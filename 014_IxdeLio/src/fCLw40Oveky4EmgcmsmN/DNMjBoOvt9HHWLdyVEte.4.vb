@@ -336,6 +336,11 @@ Partial Friend Class frmDeviceEditor
         ValorizzaDatiELF()
     End Sub
 
+    ''' <summary>After a change of the ELF settings the device is validated again, when automatic validation is on.</summary>
+    Private Sub ValidazioneAutomatica()
+        If EnableAutomaticValidation Then ValidazioneDellaElf_Just_Load_it()
+    End Sub
+
     Private Sub ValidazioneDellaElf_Just_Load_it()
         ' Set unconditionally because this path is started by hand, whatever the user's
         ' automatic-validation setting is.
