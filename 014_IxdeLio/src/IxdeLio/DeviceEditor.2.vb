@@ -51,7 +51,7 @@ Partial Friend Class frmDeviceEditor
         Dim ac As BarForm
         Dim ad As Boolean
 
-        If IsElfOriented Then
+        If DeviceSettingsList(DeviceKey).ElfOriented Then
             s = SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseIndex(extern_shared_IndiceDevice)
 
             ' Nothing changes when the base has more than one child. The message only offers OK in
@@ -87,7 +87,7 @@ Partial Friend Class frmDeviceEditor
 
                     ' Any parsed ELF is disposed and replaced by a fresh instance. This keeps the
                     ' old file's data out of the reload.
-                    If IsElfOriented Then
+                    If DeviceSettingsList(DeviceKey).ElfOriented Then
                         If ElfClassObject IsNot Nothing Then
                             ElfClassObject.Dispose()
                             ElfClassObject = Nothing
@@ -112,7 +112,7 @@ Partial Friend Class frmDeviceEditor
                     RefreshChecksums()
                     RefreshKernelForm()
                     UpdateTranslationGroup()
-                    SetElfMode(IsElfOriented)
+                    SetElfMode(DeviceSettingsList(DeviceKey).ElfOriented)
                     LoadCanSettings(ac)
                     KblOwPXr4Zo()
                     RyHOwXPXFoq()
@@ -152,7 +152,7 @@ Partial Friend Class frmDeviceEditor
 
             SetEventsEnabled(False)
 
-            If IsElfOriented Then
+            If DeviceSettingsList(DeviceKey).ElfOriented Then
                 If ElfClassObject IsNot Nothing Then
                     ElfClassObject.Dispose()
                     ElfClassObject = Nothing
@@ -177,7 +177,7 @@ Partial Friend Class frmDeviceEditor
             RefreshKernelForm()
             UpdateTranslationGroup()
 
-            SetElfMode(IsElfOriented)
+            SetElfMode(DeviceSettingsList(DeviceKey).ElfOriented)
             LoadCanSettings(ag)
             KblOwPXr4Zo()
             RyHOwXPXFoq()

@@ -112,7 +112,5 @@ Partial Class frmDeviceEditor
     Private NOREAD_DB, IsRebuilding, UserClick, bIgnora_LoadProject_RaiseEvent, GRUPPO_AFFERENTE_MSGBOX, FromHandlerNotOking As Boolean
     Private MustSetELFKernelFlag, MustSetKernelFlag As Boolean
     Private g_VISIBILITY_FORCED_MODE As Boolean
-    Private IsElfOriented As Boolean
-    Private UseElf As Boolean
 End Class
 End Namespace

@@ -35,11 +35,11 @@ Partial Friend Class frmDeviceEditor
 
         ' The description group is hidden in ELF mode because the description is derived there,
         ' not typed in.
-        GroupDesc.Visible = Not IsELFOriented
+        GroupDesc.Visible = Not DeviceSettingsList(DeviceKey).ElfOriented
 
         ConnettiDBAnnotazioni()
 
-        If Not IsELFOriented Then
+        If Not DeviceSettingsList(DeviceKey).ElfOriented Then
 
             ' Row 0 of TabCan and of ELFData must exist. Every read here uses it without a check.
             DescrizioneDiTabCan.Text = DeviceDataSet.Tables("TabCan").Rows(0).Item("Descrizione")
@@ -94,7 +94,7 @@ Partial Friend Class frmDeviceEditor
             ELFValidationGroup.Visible = False
         End If
 
-        If IsELFOriented Then
+        If DeviceSettingsList(DeviceKey).ElfOriented Then
 
             Dim ELFDateVar As DateTime
 
@@ -172,7 +172,7 @@ Partial Friend Class frmDeviceEditor
             ElfStringIDNameBox.Text = StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFIDStringName")
             Dim _errore As String = ""
             Dim _addr As UInt64 = 0
-            If GetOfflineAddressFromContent(IsELFOriented, StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFIDStringAddress"), _errore, _addr, -1) Then
+            If GetOfflineAddressFromContent(DeviceSettingsList(DeviceKey).ElfOriented, StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFIDStringAddress"), _errore, _addr, -1) Then
                 If _addr >= 0 Then
                     ElfStringIDAddress.Text = "0x" & FixedSizeAddressHex(_addr, 4)
                 End If
@@ -228,15 +228,15 @@ Partial Friend Class frmDeviceEditor
             ButtonElfOriented.Text = GetLangItem(Me.Name, "BUTTON_SWITCH_TO_ELFORIENTED", Nothing)
         End If
         'if in the devide are disabled a lot of feaures we can'r create nemonic channels
-        If IsELFOriented Then
+        If DeviceSettingsList(DeviceKey).ElfOriented Then
             GetChannelsControl().ChannelsNavigator_AddNewItem.Visible = FeatureAddNewItem
         End If
-        GetChannelsControl().ChannelsNavigator_Validazione.Visible = IsELFOriented And FeatureAddNewItem
+        GetChannelsControl().ChannelsNavigator_Validazione.Visible = DeviceSettingsList(DeviceKey).ElfOriented And FeatureAddNewItem
 
-        GetChannelsControl().ChannelsNavigator_TSSizeChecker.Visible = Not IsELFOriented
-        GetChannelsControl().ChannelsNavigator_AddNewItem.Visible = Not IsELFOriented
-        GetChannelsControl().ChannelsNavigator_CompleteWithDevice.Visible = IsELFOriented And FeatureAddNewItem
-        If Not IsELFOriented Then
+        GetChannelsControl().ChannelsNavigator_TSSizeChecker.Visible = Not DeviceSettingsList(DeviceKey).ElfOriented
+        GetChannelsControl().ChannelsNavigator_AddNewItem.Visible = Not DeviceSettingsList(DeviceKey).ElfOriented
+        GetChannelsControl().ChannelsNavigator_CompleteWithDevice.Visible = DeviceSettingsList(DeviceKey).ElfOriented And FeatureAddNewItem
+        If Not DeviceSettingsList(DeviceKey).ElfOriented Then
             ' Items 8 and 1 are shown only in ELF mode and item 2 only in non-ELF mode.
             GetChannelsControl().ChannelsBar.ChangeItem(8, Nothing, Nothing, Nothing, Nothing, False, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
             GetChannelsControl().ChannelsBar.ChangeItem(2, Nothing, Nothing, Nothing, Nothing, True, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)

@@ -30,12 +30,12 @@ Partial Friend Class frmDeviceEditor
 
         MakeSaveButtonsAvailable(False)
 
-        If o3Gxkr0IjStCC3rjNF9N.S3A0OPf3FgU Then
+        If DeviceSettingsList(DeviceKey).ElfOriented Then
 
             Dim NewFileName As String
             Dim FileDate As Date
 
-            NewFileName = u7m9xa00ThIPqItsxYvl.oH50Qx5Eh6g(FileDate)
+            NewFileName = GetELFName(FileDate)
             ' The previous ElfClass is disposed before it is replaced, so only one instance is
             ' held at a time.
             If ElfClassObject IsNot Nothing Then
@@ -62,10 +62,10 @@ Partial Friend Class frmDeviceEditor
 
         ' After the special functions, each calibration table is passed again together with its
         ' matching list.
-        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(dlZ0ikTLn3y(), DeviceDataSet.Tables("CalibrationCurves"))
-        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(AN10ipcp6vF(), DeviceDataSet.Tables("CalibrationMaps"))
-        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(XD40iVC54UG(), DeviceDataSet.Tables("CalibrationCuboids"))
-        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(Oy10i99DqAQ(), DeviceDataSet.Tables("CalibrationSharedAxes"))
+        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(GetCalibrationCurvesControl(), DeviceDataSet.Tables("CalibrationCurves"))
+        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(GetCalibrationMapsControl(), DeviceDataSet.Tables("CalibrationMaps"))
+        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(GetCalibrationCuboidsControl(), DeviceDataSet.Tables("CalibrationCuboids"))
+        u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(GetCalibrationSharedAxesControl(), DeviceDataSet.Tables("CalibrationSharedAxes"))
         u7m9xa00ThIPqItsxYvl.qEA0QXFTqKd()
     End Sub
 

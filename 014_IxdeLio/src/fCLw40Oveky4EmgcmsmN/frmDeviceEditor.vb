@@ -577,7 +577,7 @@ Partial Friend Class frmDeviceEditor
         SetEventsEnabled(False)
 
         ' Any previous ElfClass is disposed before a new one replaces it.
-        If UseElf = True Then
+        If DeviceSettingsList(DeviceKey).ElfOriented = True Then
             If ElfClassObject IsNot Nothing Then
                 ElfClassObject.Dispose()
                 ElfClassObject = Nothing
@@ -600,8 +600,8 @@ Partial Friend Class frmDeviceEditor
 
         ControlloDatiTabPageELF = False
 
-        If UseElf = True Then
-            ' ControlloDatiTabPageELF becomes True only when UseElf is set and the ELF file named
+        If DeviceSettingsList(DeviceKey).ElfOriented = True Then
+            ' ControlloDatiTabPageELF becomes True only when the device is ELF-oriented and the ELF file named
             ' in row 0 of ELFData exists on disk. It alone decides whether validation can be
             ' offered below.
             If File.Exists(GetElfFullPath(StringModule.StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName"))) = True Then
@@ -628,7 +628,7 @@ Partial Friend Class frmDeviceEditor
         VerificaTabDiagReset()
         WriteLog("caricamento - fine VerificaStrutturaTabDiagReset", False)
         'Verifica presenza di almeno un comando nella tabella load
-        VerificaLoadTable(UseElf)
+        VerificaLoadTable(DeviceSettingsList(DeviceKey).ElfOriented)
 
         'Controllo Minimi e Massimi
         ControlloMinimiMassimi()
@@ -679,7 +679,7 @@ Partial Friend Class frmDeviceEditor
 
         WriteLog("caricamento - valuto validazione", False)
 
-        If UseElf = True Then
+        If DeviceSettingsList(DeviceKey).ElfOriented = True Then
             ' Message 64 names the ELF file whenever both flags are on, even if that file is
             ' missing.
             If EnableAutomaticValidation = True Then
@@ -739,7 +739,7 @@ Partial Friend Class frmDeviceEditor
                     EnableAutomaticValidation = False
                     HideMapItem()
                     ClearFSPGrid()
-                    Check_enable_dimension(UseElf)
+                    Check_enable_dimension(DeviceSettingsList(DeviceKey).ElfOriented)
                     RefreshMapItems()
                     If DeviceDataSet.HasChanges Or HasPendingModifications() Then
 
@@ -749,7 +749,7 @@ Partial Friend Class frmDeviceEditor
                 End If
 
             Else
-                ' Reached when UseElf is on but the ELF file named in ELFData does not exist.
+                ' Reached when the device is ELF-oriented but the ELF file named in ELFData does not exist.
                 ' Validation cannot run, and message 32 is shown only if the device requires
                 ' automatic validation.
                 EnableAutomaticValidation = False
@@ -762,7 +762,7 @@ Partial Friend Class frmDeviceEditor
                 'FINE inserimento tasti traduzioni'
                 HideMapItem()
                 ClearFSPGrid()
-                Check_enable_dimension(UseElf)
+                Check_enable_dimension(DeviceSettingsList(DeviceKey).ElfOriented)
                 RefreshMapItems()
                 If DeviceDataSet.HasChanges Or HasPendingModifications() Then
 
@@ -777,7 +777,7 @@ Partial Friend Class frmDeviceEditor
             AutomaticValidationIsRequiredByUser.Checked = DeviceDataSet.Tables("ELFData").Rows(0).Item("AutomaticValidation")
             AutomaticValidationIsEnabled.Checked = EnableAutomaticValidation
         Else
-            ' Without ELF use no validation runs, and save depends only on load-time corrections.
+            ' When the device is not ELF-oriented no validation runs, and save depends only on load-time corrections.
             If DeviceDataSet.HasChanges Or HasPendingModifications() Then
 
                 'abilita o meno la possibilita' di salvare il device
