@@ -188,7 +188,7 @@ Partial Friend Class frmDeviceEditor
                     IxdeLio.EditorElaborazioneTabCanModule.DrawVirtualCheckListView()
 
                     'CHANNELS_ALL
-                    IxdeLio.EditorElaborazioneTabCanModule.DrawCheckListView()
+                    GetChannelsControl().RiempiDataGridCanali()
 
                     IxdeLio.EditorElaborazioneTabCanModule.DrawValuesCheckListView()
                 Else
