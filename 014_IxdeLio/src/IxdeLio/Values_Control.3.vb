@@ -19,10 +19,10 @@ Namespace IxdeLio
                 ' ASAPName go through StringaNonNull instead.
                 ValuesBar.ChangeItem(33, Nothing, CStr(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_Format")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
                 ValuesBar.ChangeItem(34, Nothing, CStr(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_Unit")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
-                ' The column name is built from the language ID, so ID 2 reads "VarNameL2". A
+                ' The column name is built from the language index, so index 2 reads "VarNameL2". A
                 ' matching column must exist for every language in use.
-                ValuesBar.ChangeItem(15, Nothing, CStr(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("VarNameL" & CStr(framework_language_id))), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
-                ValuesBar.ChangeItem(16, Nothing, CStr(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("DescL" & CStr(framework_language_id))), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+                ValuesBar.ChangeItem(15, Nothing, CStr(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("VarNameL" & CStr(SharedVars.extern_Selected_Language))), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
+                ValuesBar.ChangeItem(16, Nothing, CStr(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("DescL" & CStr(SharedVars.extern_Selected_Language))), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
                 ValuesBar.ChangeItem(70, Nothing, CStr(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Notes")), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
 
                 ' ASAPName and ASAP3UsesELFAddress are optional columns. When one is absent, its
@@ -81,7 +81,7 @@ Namespace IxdeLio
                         'Disponibile solo per variabili che non usano formule
                         If CBool(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Exportable")) Then
                             CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Exportable") = False
-                            ImpostaRecordModificato(True)
+                            SetChangedflag(True)
                             AggiornaStatoModifiche()
                         End If
                         ValuesBar.ChangeItem(60, Nothing, CBool(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Exportable")), Nothing, Nothing, False, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
