@@ -353,6 +353,8 @@ Public Class FrmListaOggettiELF
 
         If Me.Visible Then
             EventsAreAllowed = True
+            ' The grid makes its columns again once it is shown: they are shown, named and sized again.
+            If ZZ1 IsNot Nothing Then rappresentazione()
         End If
 
     End Sub
