@@ -39,11 +39,11 @@ Partial Friend Class frmDeviceEditor
         ' therefore replaced by the stored value.
         CanIDBaseToPC_App.Text = CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT3)
 
-        UpdateCanIdFields(True)
+        ValidateCanIDApp(True)
 
 
-        UpdateApplicationSettings(True)
-        RefreshCanSummary()
+        TextChanged_App(True)
+        Formattazione()
     End Sub
 
     Private Sub ButtonElfOriented_Click(ByVal e As Object, ByVal m As System.EventArgs) Handles ButtonElfOriented.Click
@@ -81,7 +81,7 @@ Partial Friend Class frmDeviceEditor
                     ' Handlers stay off for the whole reload, so filling the controls from the
                     ' data does not run the edit handlers. They are switched back on only after
                     ' every view is loaded.
-                    EventiAbilitati = False
+                    StartupModule.ApplicationReady = False
 
                     SetEventsEnabled(False)
 
@@ -108,18 +108,18 @@ Partial Friend Class frmDeviceEditor
                     RefreshCalibrationList()
                     LoadTables(ac)
                     LoadIdentifiers(ac)
-                    RefreshIdentifierList()
+                    CanIDs()
                     RefreshChecksums()
-                    RefreshEcuInfo()
-                    RefreshTranslations()
+                    RefreshKernelForm()
+                    UpdateTranslationGroup()
                     SetElfMode(IsElfOriented)
                     LoadCanSettings(ac)
-                    RefreshApplicationLine()
-                    RefreshKernelLine()
-                    RefreshAddressFilters()
+                    KblOwPXr4Zo()
+                    RyHOwXPXFoq()
+                    AddressRangeCheck()
                     RefreshValidation()
                     RefreshTabs()
-                    EventiAbilitati = True
+                    StartupModule.ApplicationReady = True
 
                     SetEventsEnabled(True)
                     SetTitle(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice)
@@ -148,7 +148,7 @@ Partial Friend Class frmDeviceEditor
             ag.Refresh()
             IsRebuilding = True
 
-            EventiAbilitati = False
+            StartupModule.ApplicationReady = False
 
             SetEventsEnabled(False)
 
@@ -172,19 +172,19 @@ Partial Friend Class frmDeviceEditor
             RefreshCalibrationList()
             LoadTables(ag)
             LoadIdentifiers(ag)
-            RefreshIdentifierList()
+            CanIDs()
             RefreshChecksums()
-            RefreshEcuInfo()
-            RefreshTranslations()
+            RefreshKernelForm()
+            UpdateTranslationGroup()
 
             SetElfMode(IsElfOriented)
             LoadCanSettings(ag)
-            RefreshApplicationLine()
-            RefreshKernelLine()
-            RefreshAddressFilters()
+            KblOwPXr4Zo()
+            RyHOwXPXFoq()
+            AddressRangeCheck()
             RefreshValidation()
             RefreshTabs()
-            EventiAbilitati = True
+            StartupModule.ApplicationReady = True
 
             SetEventsEnabled(True)
             SetTitle(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice)

@@ -2,7 +2,7 @@ Namespace fCLw40Oveky4EmgcmsmN
 ''' <summary>
 ''' Save: the device's data set written back into its file (device extern_shared_IndiceDevice of the
 ''' list) through the device list, after which the editor ends with ReloadList so the list reads it
-''' again; and the question asked when the window closes with changes.
+''' again; and the question ChiusuraProgetto asks when the window closes with changes.
 ''' </summary>
 Partial Friend Class frmDeviceEditor
 
@@ -20,17 +20,19 @@ Partial Friend Class frmDeviceEditor
         Return True
     End Function
 
+    ''' <summary>The device read again from its file (device extern_shared_IndiceDevice of the list), after the file was moved or rewritten.</summary>
+    Public Sub ReloadDeviceData()
+        Dim device As New DorroLio.ECTDevice(SharedVars, False, extern_shared_IndiceDevice)
+        If Not device.Loaded Then Exit Sub
+        DeviceDataSet = device.DeviceDataSet
+        DeviceFileName = device.DeviceFileName
+    End Sub
+
     ''' <summary>Yes saves, No leaves the changes, Cancel keeps the window open.</summary>
     Public Function AskSaveProject() As MsgBoxResult
         Dim answer As MsgBoxResult = MsgBox(GetLangItem(Me.Name, "BUTTON_CMD2") & "?", MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Question, Text)
         If answer = MsgBoxResult.Yes AndAlso Not SaveProject(False, CurrentSaveProjectType) Then Return MsgBoxResult.Cancel
         Return answer
-    End Function
-
-    ''' <summary>The window may close: nothing unsaved, or the user answered the question.</summary>
-    Public Function ConfirmAbandonDevice() As Boolean
-        If Not (DeviceDataSet.HasChanges() OrElse HasPendingModifications()) Then Return True
-        Return AskSaveProject() <> MsgBoxResult.Cancel
     End Function
 
 End Class
