@@ -260,7 +260,7 @@ Partial Public Class ChannelsControl
                                 ClearNeedListChild(CHANNELS_ALL)
                                 UpdateDB()
                                 SD10s_CHANNELS_UPDATENEEDLIST_ALL(CHANNELS_ALL)
-                                AggiornaGruppiCanaleCorrente()
+                                ModifyVarGroupLink(ChannelsNavigator, CHANNELS_Groups, "", "")
                                 AggiornaGraficoCanali()
                             End If
                         End If

@@ -60,7 +60,7 @@ Partial Public Class ChannelsControl
         frmDeviceEditor.MakeSaveButtonsAvailable(False)
         AggiornaDatiCanale()
       Else
-        EnableDisableControls()
+        PulsanteAbilitazionePulsantiCanale(IndiceRecordCanaleCorrenteBase0)
       End If
       CheckAllPropertiesModify(CHANNELS_ALL)
     End If
@@ -145,7 +145,7 @@ Partial Public Class ChannelsControl
           ' is the only thing that keeps the rescale pending for saving.
           DeviceDataSet.Tables("Channels").AcceptChanges()
           SetChangedflag(True)
-          EnableDisableControls()
+          PulsanteAbilitazionePulsantiCanale(IndiceRecordCanaleCorrenteBase0)
         End If
         Windows.Forms.Cursor.Current = Cursors.Default
 
@@ -215,7 +215,7 @@ Partial Public Class ChannelsControl
     frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageScalings") ' passa subito alla scheda degli scaling
     For RowCount As Integer = 0 To GetScalingsControl().ScalingsNavigator.BindingSource.Count - 1 ' ricerca dello scaling
       Dim Riga As DataRow = CType(GetScalingsControl().ScalingsNavigator.BindingSource.List(RowCount), DataRowView).Row
-      If CStr(Riga("ID")) = EstraiCodiceScaling(DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0), "Channel_") Then
+      If CStr(Riga("ID")) = StringaNonNull(DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0), "Channel_ScalingID") Then
         GetScalingsControl().ScalingsNavigator.BindingSource.Position = RowCount
         Exit For
       End If
@@ -253,7 +253,7 @@ Partial Public Class ChannelsControl
     ' As in the rescale, the rebuilt table is accepted as a baseline, and HasChangesCh(True) is
     ' what marks the new order as still to be saved.
     DeviceDataSet.Tables("Channels").AcceptChanges()
-    EnableDisableControls()
+    PulsanteAbilitazionePulsantiCanale(IndiceRecordCanaleCorrenteBase0)
     frmDeviceEditor.Enabled = True
   End Sub
 
@@ -339,7 +339,7 @@ Partial Public Class ChannelsControl
     Else
       IndiceRecordCanaleCorrenteBase0 = -1
     End If
-    EnableDisableControls()
+    PulsanteAbilitazionePulsantiCanale(IndiceRecordCanaleCorrenteBase0)
     CheckAllPropertiesModify(GetChannelsControl().CHANNELS_ALL)
     CorreggiRappresentazioneVerticalScrollBarDataGridView(GetChannelsControl().CHANNELS_ALL)
     GetChannelsControl().Visible = True
@@ -362,7 +362,7 @@ Partial Public Class ChannelsControl
           Next
           If found = False Then
             RiportaValoriControlliSuDataRow(CHANNELS_ALL)
-            AggiungiLinkAGruppo(ChannelsNavigator, CHANNELS_Groups, ID_Group, "")
+            ModifyVarGroupLink(ChannelsNavigator, CHANNELS_Groups, ID_Group, "")
             ' After the link list changes, the delete button follows whether any row is still
             ' selected.
             CHANNELS_eliminaLinkAGruppo.Enabled = CHANNELS_Groups.SelectedRows.Count > 0
@@ -380,7 +380,7 @@ Partial Public Class ChannelsControl
           RiportaValoriControlliSuDataRow(CHANNELS_ALL)
           ' The same routine serves removal: the add ID is left empty, and the selected group's ID
           ' goes in the second argument.
-          AggiungiLinkAGruppo(ChannelsNavigator, CHANNELS_Groups, "", CType(CHANNELS_Groups.Rows(CHANNELS_Groups.SelectedCells(0).RowIndex).Cells("ID").Value, String))
+          ModifyVarGroupLink(ChannelsNavigator, CHANNELS_Groups, "", CType(CHANNELS_Groups.Rows(CHANNELS_Groups.SelectedCells(0).RowIndex).Cells("ID").Value, String))
           CHANNELS_eliminaLinkAGruppo.Enabled = CHANNELS_Groups.SelectedRows.Count > 0
           CheckAllPropertiesModify(CHANNELS_ALL)
         End If

@@ -153,5 +153,25 @@ Partial Module CommonModule
         Return righe.Length > 0 AndAlso StringaNonNull(righe(0), "Inheritable") = "True"
     End Function
 
+    ''' <summary>
+    ''' The current object of the navigator linked to group idAggiungi and unlinked from group idTogli (its GroupID list,
+    ''' IDs in upper case separated by ;), and the grid of its groups shown again; empty IDs change nothing.
+    ''' </summary>
+    Public Sub ModifyVarGroupLink(ByVal navigatore As BindingNavigator, ByVal gruppi As DataGridView, ByVal idAggiungi As String, ByVal idTogli As String)
+        If navigatore.BindingSource Is Nothing OrElse navigatore.BindingSource.Current Is Nothing Then Exit Sub
+        Dim riga As DataRow = CType(navigatore.BindingSource.Current, DataRowView).Row
+        If Not riga.Table.Columns.Contains("GroupID") Then Exit Sub
+        Dim elenco As New List(Of String)(StringaNonNull(riga, "GroupID").ToUpper.Split({";"c}, StringSplitOptions.RemoveEmptyEntries))
+        If idAggiungi <> "" AndAlso Not elenco.Contains(idAggiungi.ToUpper) Then elenco.Add(idAggiungi.ToUpper)
+        If idTogli <> "" Then elenco.Remove(idTogli.ToUpper)
+        If String.Join(";", elenco) <> StringaNonNull(riga, "GroupID") Then riga("GroupID") = String.Join(";", elenco) : SetChangedflag(True)
+        Dim collegati As New DataTable
+        collegati.Columns.Add("ID", GetType(String))
+        For Each id As String In elenco
+            collegati.Rows.Add(id)
+        Next
+        gruppi.DataSource = collegati
+    End Sub
+
 End Module
 End Namespace
