@@ -58,7 +58,7 @@ Partial Public Class ChannelsControl
       ' refreshed. Other cells only update which controls are enabled.
       If CType(sender, DataGridView).Rows(e.RowIndex).Cells(e.ColumnIndex).GetType.Name = "DataGridViewCheckBoxCell" Then
         frmDeviceEditor.MakeSaveButtonsAvailable(False)
-        AggiornaDatiCanale()
+        VisualizzaCanale(IndiceRecordCanaleCorrenteBase0, True)
       Else
         PulsanteAbilitazionePulsantiCanale(IndiceRecordCanaleCorrenteBase0)
       End If

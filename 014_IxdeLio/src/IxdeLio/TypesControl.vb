@@ -923,7 +923,7 @@ Public Class TypesControl
                 End If
             End If
         Next
-        MostraElenco(Join(nonReferenziate.ToArray, vbCrLf))
+        MostraMessageBoxConPossibiltaDiCopiareTestoErrore(Join(nonReferenziate.ToArray, vbCrLf))
 
     End Sub
 End Class

@@ -32,5 +32,16 @@ Partial Public Class TypesControl
         If TypesNavigator.BindingSource IsNot Nothing AndAlso TypesNavigator.BindingSource.Current IsNot Nothing Then frmS.ValidaCampoScalatura(CType(TypesNavigator.BindingSource.Current, DataRowView).Row, TYPE_MAXSIZE, False, "", True, True)
     End Sub
 
+    ''' <summary>The text starts with a hexadecimal digit.</summary>
+    Private Function IsHexChar(ByVal testo As String) As Boolean
+        Return testo <> "" AndAlso Uri.IsHexDigit(testo(0))
+    End Function
+
+    ''' <summary>An ELF variable's name without its array index and member, e.g. table of table[3].x.</summary>
+    Private Function NomeBaseVariabile(ByVal nome As String) As String
+        Dim fine As Integer = nome.IndexOfAny({"["c, "."c})
+        Return If(fine < 0, nome, nome.Substring(0, fine))
+    End Function
+
 End Class
 End Namespace
