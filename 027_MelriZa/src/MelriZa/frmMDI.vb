@@ -38,6 +38,7 @@ Public Class frmMDI
         MainWindowModule.MainTabStrip = PagesTabStrip
         MainWindowModule.TabChangeTimer = EndTimer
         MainWindowModule.ContentPanel = FixedScreensContainer
+        FixedScreensContainer.Controls.Add(MelriZaCommonModule.FixedScreensContainer)
         MainWindowModule.SideSplitter = FixedScreensExpandableSplitter
         MainWindowModule.SideStatusStrip = LogFixedAreaStatusStrip
         MainWindowModule.PrimaryStatusStrip = LogStatusStrip
@@ -204,7 +205,7 @@ Public Class frmMDI
                 End If
                 Dim ev As New System.Windows.Forms.KeyEventArgs(key)
 
-                MelriZaCommonModule.ItemControllers(ActiveScreenIndex).AttivaHotKey(Me, ev)
+                MelriZaCommonModule.ItemControllers(ActiveScreenIndex).HandleKeyDown(Me, ev)
 
             End If
         End If
@@ -626,6 +627,12 @@ Public Class frmMDI
         CalibrationTools.CloseWindowByIndex(CalibrationTools.currentActivePageNO)
     End Sub
 
+
+    ''' <summary>The theme of the display windows, switched off while a page is saved.</summary>
+    Private ReadOnly StyleManager1 As New DevComponents.DotNetBar.StyleManager()
+    Public Function GetStyleManager() As DevComponents.DotNetBar.StyleManager
+        Return StyleManager1
+    End Function
 
 End Class
 End Namespace

@@ -250,7 +250,7 @@ Namespace VEAXKUri1SumupvQThgK
 
                     Dim file_da_leggere As String = MelriZaCommonModule.FormStates(IdxWin).Base.DeviceCompleFileName_full
 
-                    Dim myECTLimitClass As New TalvaLor.ECTLimitsClass(AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.GridFilterService, AppContext.AppContext.RunningLocation, MelriZaCommonModule.OperatorName)
+                    Dim myECTLimitClass As New TalvaLor.ECTLimitsClass(AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.DeviceCatalog, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.GridFilterService, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName)
                     If myECTLimitClass.Leggi_valori_formula_on_line(CType(AppContext.AppContext.MainForm, System.Windows.Forms.Form).Text, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), myform, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, file_da_leggere, 1, Dictionary_Variabili_da_Formula) = True Then
                         Error_on_formula = True
                     End If
@@ -356,9 +356,9 @@ Namespace VEAXKUri1SumupvQThgK
             MainWindow.MainWindowModule.IsUpdating = False
 
             Dim il_main_root_rstate As Boolean
-            il_main_root_rstate = AppContext.AppContext.MainForm.RootTabContainer().Enabled
+            il_main_root_rstate = AppContext.AppContext.MainForm.PagesTabStrip.Enabled
 
-            AppContext.AppContext.MainForm.RootTabContainer().Enabled = False
+            AppContext.AppContext.MainForm.PagesTabStrip.Enabled = False
 
             If ResolveKind() = App.DeviceStatus.CalibrationTools.LoadStatus.HorizontalView Then
                 ' la visualizzazione è in orizzontale in multifinestra
@@ -394,7 +394,7 @@ Namespace VEAXKUri1SumupvQThgK
                     ContentPanel.Refresh()
 
                     'Per aggiornare eventuale scrollbar multiwindow/ multifinestra
-                    Dim myTabContainer As MelriZa.UserControlTabContainer = App.DeviceStatus.CalibrationTools.FindPageByKey(ActiveWindowProvider.GetActiveWindowKey())
+                    Dim myTabContainer As MelriZa.UserControlTabContainer = App.DeviceStatus.CalibrationTools.FindPageByKey(ActiveWindowProvider.GetActivePageKey())
                     ' In multi-window view the tab container's bar must relayout to account for
                     ' the new scrollbar.
                     If myTabContainer IsNot Nothing Then
@@ -473,7 +473,7 @@ Namespace VEAXKUri1SumupvQThgK
                     For Each ctrl_winclass_a As TalvaLor.CtrlWinClass In MelriZaCommonModule.ControlCache(IdxWin).Values
                         If ctrl_winclass_a.CtrlAggiornabile = True Then
                             If ctrl_winclass_a.OrdineScritturaPerLogStoreEChart = ordine_di_lettura Then
-                                SetupControlAndFormSource(enbable_graf, ctrl_winclass_a, -1, False, True, True)
+                                LayoutDisplayControl(enbable_graf, ctrl_winclass_a, -1, False, True, True)
                                 ' Only the first control with a matching order number is set up.
                                 ' If two controls shared a number, that first one would be set up
                                 ' once per occurrence.
@@ -506,14 +506,14 @@ Namespace VEAXKUri1SumupvQThgK
                             End If
                         End If
 
-                        SetupControlAndFormSource(enbable_graf, ctrl_winclass_a, -1, False, True, True)
+                        LayoutDisplayControl(enbable_graf, ctrl_winclass_a, -1, False, True, True)
                     End If
                 Next
             End If
 
             MainWindow.MainWindowModule.IsUpdating = avanzamento_bar
 
-            AppContext.AppContext.MainForm.RootTabContainer().Enabled = il_main_root_rstate
+            AppContext.AppContext.MainForm.PagesTabStrip.Enabled = il_main_root_rstate
 
             found_bar = False
             For Each controlmyformd As System.Windows.Forms.Control In ContentPanel.Controls

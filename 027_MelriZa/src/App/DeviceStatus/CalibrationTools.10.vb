@@ -294,7 +294,7 @@ Namespace App.DeviceStatus
 
                     For Each DockContainerItem In TabContainers
 
-                        For Each bar As DevComponents.DotNetBar.Bar In DockContainerItem.GetDotNetBarManager().Bars
+                        For Each bar As DevComponents.DotNetBar.Bar In DockContainerItem.GetBarManager().Bars
                             If bar.DockSide = DevComponents.DotNetBar.eDockSide.Document Then
 
                                 For Each button As DevComponents.DotNetBar.BaseItem In bar.Items
@@ -314,7 +314,7 @@ Namespace App.DeviceStatus
                                         ' The tab is switched only when the page has a name and it
                                         ' differs from the current page.
                                         If ActiveWindowProvider.GetActivePageKey() <> ItemControllers(currentActivePageNO).PageKey And ItemControllers(currentActivePageNO).PageKey <> "" Then
-                                            AppContext.AppContext.MainForm.PagesTabStrip.SelectedTab = AppContext.AppContext.MainForm.PagesTabStrip.GetItem(ItemControllers(currentActivePageNO).PageKey)
+                                            AppContext.AppContext.MainForm.PagesTabStrip.SelectedTab = AppContext.AppContext.MainForm.PagesTabStrip.Tabs(ItemControllers(currentActivePageNO).PageKey)
                                         End If
 
                                         ActivateWindowByIndex = True
@@ -409,7 +409,7 @@ Namespace App.DeviceStatus
             ' This fallback also runs when no loaded page is online or the activation attempt
             ' threw. Fixed screens that don't match are deactivated here too.
             If Not ActivateWindowByIndex Then
-                For Each bar As DevComponents.DotNetBar.Bar In FixedScreensContainer.GetDotNetBarManager().Bars
+                For Each bar As DevComponents.DotNetBar.Bar In FixedScreensContainer.GetBarManager().Bars
                     If bar.DockSide = DevComponents.DotNetBar.eDockSide.Document Then
                         For Each button As DevComponents.DotNetBar.BaseItem In bar.Items
                             Dim WAS As ScreenContent = CType(CType(button, DevComponents.DotNetBar.DockContainerItem).Control, ScreenContent)

@@ -106,11 +106,11 @@ Partial Module CalibrationTools
         Dim ChannelDb As String = ""
 
         Select Case ctrlWin.tipo
-            ' Operation controls are always refreshed by Aggiorna_operation and skip all the
+            ' Operation controls are always refreshed by their window (OnControlChanged) and skip all the
             ' channel handling below.
             Case Costanti.CST_CTRL_OPERATION
                 'potrebbero essere cambiati i default, tanto li devo aggiornare in ogni caso
-                ShowMessage.Aggiorna_operation(ctrlWin)
+                ItemControllers(ctrlWin.windowindex).OnControlChanged(ctrlWin)
                 Exit Sub
             Case Else
         End Select
@@ -128,9 +128,9 @@ Partial Module CalibrationTools
             Exit Sub
         End If
 
-        Dim ForceSelectSourceIfAlreadyOpened As Integer = AppContext.AppContext.ForceSelectSource
+        Dim ForceSelectSourceIfAlreadyOpened As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface = AppContext.AppContext.RemoteDeviceManager
         ' The channel settings are reloaded only when setCurrentDtb returns True.
-        If FormStates(ctrlWin.windowindex).setCurrentDtb(AppContext.AppContext.CurrentDatabase, ForceSelectSourceIfAlreadyOpened, ChannelDb, AppContext.AppContext.DeviceCatalog) Then
+        If FormStates(ctrlWin.windowindex).setCurrentDtb(AppContext.AppContext.MainForm, ForceSelectSourceIfAlreadyOpened, ChannelDb, AppContext.AppContext.DeviceCatalog) Then
 
             'se sono qui il DB del canale è cambiato, devo lo cambiare solo se non sono 
             'in un grafico o se sono in edit rete, perchè se è fisso va bene e se voglio modificare le proprietà lo devo inhibire
@@ -561,8 +561,8 @@ Partial Module CalibrationTools
                     If IsNothing(BackgroundControl.BackgroundImage) = False Then
                         BackgroundControl.BackgroundImage = Nothing
                     End If
-                    If ActiveWindowProvider.BackGroundImageSaveComeCorrenteFilePath() <> "" Then
-                        Dim CurrTab As UserControlTabContainer = FindPageByKey(ActiveWindowProvider.BackGroundImageSaveComeCorrenteFilePath())
+                    If ActiveWindowProvider.GetActivePageKey() <> "" Then
+                        Dim CurrTab As UserControlTabContainer = FindPageByKey(ActiveWindowProvider.GetActivePageKey())
                         If CurrTab IsNot Nothing Then
                             CurrTab.AttivaDocumentiTabbati()
                         End If
@@ -602,7 +602,7 @@ Partial Module CalibrationTools
             ResetLoadedWindows()
 
             If FlagBits = 1 Then
-                ItemControllers(Offset).ShowGraphsSoloMotori(0, 0, True)
+                ItemControllers(Offset).RefreshCalibrationGraphs()
             End If
         End If
 
