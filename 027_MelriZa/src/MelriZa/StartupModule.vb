@@ -22,6 +22,8 @@ Module StartupModule
         AppContext.AppContext.ModalDialogForm = New CalneZa.AboutBox(My.Application.Info)
         AppContext.AppContext.GridFilterService = New TalvaLor.CalibrationModifier(AppContext.AppContext.RemoteDeviceManager, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), ApplicationID)
         AppContext.AppContext.Devices = TalvaLor.EvneZa.GetIps(False)
+        ' One free window slot (AllocateDisplaySlot reuses or grows them).
+        MelriZaCommonModule.FormStates = {New DisplayFormStateClass()}
         AppContext.AppContext.RunningFromExe = True
         Return online
     End Function
