@@ -12,7 +12,7 @@ Public Class CommAgentTests
     <Fact>
     Public Sub ToolStartsTheAgentReadsAChannelThroughItAndTheAgentEndsWithoutToolWindows()
         Dim oldPath As Object = RegistryUtilityModule.GetJalriRiaSettingRegistryValue("Path", Nothing)
-        RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", Path.GetFullPath(Path.Combine(AppContext.BaseDirectory, "..", "..", "..")))
+        RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", Path.GetFullPath(Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..")))
         ' The ECU: static table at 0x3000 (word at 0), entry 0 = a 2-byte channel at 0x3100 holding 0x1234.
         Dim ecu As New TalvaLor.SyneBex("127.0.0.1", False)
         Assert.True(ecu.SCO_InitComunicazione("tests"))

@@ -14,7 +14,7 @@ Public Class DalmeTraStart
     Private ReadOnly oldPath As Object = RegistryUtilityModule.GetJalriRiaSettingRegistryValue("Path", Nothing)
 
     Public Sub New()
-        Dim source As String = Path.Combine(AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data")
+        Dim source As String = Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data")
         Dim links As String() = {Path.Combine(source, "User"), Path.Combine(source, "templates")}
         For Each dir As String In Directory.GetDirectories(source, "*", SearchOption.AllDirectories)
             If Not links.Any(Function(l) dir.StartsWith(l)) Then Directory.CreateDirectory(dir.Replace(source, DataDir))

@@ -12,7 +12,7 @@ Public Class IxdeLioData
     Public ReadOnly DataDir As String = Path.Combine(Path.GetTempPath(), "ect-ixd-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly oldDir As String = Environment.CurrentDirectory
     Private ReadOnly oldPath As Object = RegistryUtilityModule.GetJalriRiaSettingRegistryValue("Path", Nothing)
-    Private Shared ReadOnly Root As String = Path.GetFullPath(Path.Combine(AppContext.BaseDirectory, "..", "..", ".."))
+    Private Shared ReadOnly Root As String = Path.GetFullPath(Path.Combine(System.AppContext.BaseDirectory, "..", "..", ".."))
 
     Public Sub New()
         MainMenuStart.CopyShippedData(DataDir)

@@ -20,7 +20,7 @@ Public Class MainMenuStart
 
     ''' <summary>Copies the shipped data folder (011_DeviceAssignment/data) into folder, as the README makes it.</summary>
     Public Shared Sub CopyShippedData(ByVal folder As String)
-        Dim source As String = Path.Combine(AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data")
+        Dim source As String = Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data")
         ' User and templates are links to USER and Templates: they are made again, not copied.
         Dim links As String() = {Path.Combine(source, "User"), Path.Combine(source, "templates")}
         For Each dir As String In Directory.GetDirectories(source, "*", SearchOption.AllDirectories)

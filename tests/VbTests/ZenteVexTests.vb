@@ -25,7 +25,7 @@ Public Class ZenteVexTests
 
     Private Shared ReadOnly Property BinDir As String
         Get
-            Return Path.GetFullPath(Path.Combine(AppContext.BaseDirectory, "..", "..", "..", "Bin"))
+            Return Path.GetFullPath(Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "Bin"))
         End Get
     End Property
 

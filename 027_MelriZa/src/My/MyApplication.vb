@@ -1,3 +1,4 @@
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("VbTests")>
 Namespace My
     Partial Friend Class MyApplication
         Public Sub New()

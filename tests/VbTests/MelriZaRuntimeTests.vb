@@ -1,0 +1,73 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports App.KnobControl
+Imports W7kHE9rWcbWLx9JQ3mTM
+Imports Xunit
+
+' 027 MelriZa, the display program: its runtime jobs (the knob box, the logs).
+Public Class MelriZaRuntimeTests
+
+    ''' <summary>A knob frame: UInt32 header 1, the command word, the knob words, then the two's-complement checksum byte.</summary>
+    Private Shared Function KnobFrame(ByVal header As UInteger, ByVal command As UInteger, ByVal words() As UInteger, Optional ByVal spoilChecksum As Boolean = False) As Byte()
+        Dim frame As New List(Of Byte)(BitConverter.GetBytes(header))
+        frame.AddRange(BitConverter.GetBytes(command))
+        For Each word In words
+            frame.AddRange(BitConverter.GetBytes(word))
+        Next
+        Dim sum As Integer = frame.Sum(Function(b) CInt(b))
+        Dim checksum As Integer = ((sum And 255) Xor 255) + 1 And 255
+        If spoilChecksum Then checksum = (checksum + 1) And 255
+        frame.Add(CByte(checksum))
+        Return frame.ToArray()
+    End Function
+
+    ''' <summary>Sends one frame as the knob box does over TCP (its user ID first) and lets the controller parse it.</summary>
+    Private Shared Function SendToKnobController(ByVal frame As Byte()) As Boolean
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+        MelriZaCommonModule.FormStates = {New MelriZa.DisplayFormStateClass()}
+        KnobController._wordValues = New UInteger(6) {}
+        KnobController.IsEnabled = True
+        KnobController.ConnectionMode = 1
+        KnobController.TcpPort = port
+        KnobController.IsDataValid = False
+        ' The host raises its events on the thread that made it; this thread only polls, as the
+        ' main window's timer does, so the events are raised where they arrive.
+        Dim context As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
+        Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
+        Assert.True(KnobController.OpenPort())
+        Threading.SynchronizationContext.SetSynchronizationContext(context)
+        Try
+            Using client As New TcpClient("127.0.0.1", port)
+                Dim stream As NetworkStream = client.GetStream()
+                For Each part As Byte() In {Text.Encoding.ASCII.GetBytes("EVK@box"), frame}
+                    stream.Write(BitConverter.GetBytes(part.Length), 0, 4)
+                    stream.Write(part, 0, part.Length)
+                Next
+                Dim deadline As Date = Now.AddSeconds(5)
+                Do
+                    KnobController.ParseBinaryFrame()
+                    If KnobController.IsDataValid OrElse KnobController._wordValues(0) <> 0 Then Exit Do
+                    Threading.Thread.Sleep(20)
+                Loop While Now < deadline
+            End Using
+        Finally
+            KnobController.ClosePort()
+        End Try
+        Return KnobController.IsDataValid
+    End Function
+
+    <Fact>
+    Public Sub KnobFrameOverTcpIsDecodedIntoItsWords()
+        Assert.True(SendToKnobController(KnobFrame(1, 7, {1234, 0, 65535, 42, 7})))
+        Assert.Equal(New UInteger() {7, 1234, 0, 65535, 42, 7, 0}, KnobController._wordValues)
+    End Sub
+
+    <Fact>
+    Public Sub KnobFrameWithAWrongChecksumIsNotTaken()
+        Assert.False(SendToKnobController(KnobFrame(1, 7, {1234, 0, 65535, 42, 7}, spoilChecksum:=True)))
+        Assert.Equal(1234UI, KnobController._wordValues(1))
+    End Sub
+End Class
