@@ -70,4 +70,57 @@ Public Class MelriZaRuntimeTests
         Assert.False(SendToKnobController(KnobFrame(1, 7, {1234, 0, 65535, 42, 7}, spoilChecksum:=True)))
         Assert.Equal(1234UI, KnobController._wordValues(1))
     End Sub
+
+    ''' <summary>A log session of the general log with one channel (engine speed, 2 bytes, rpm = raw / 4) and three rows half a second apart.</summary>
+    Private Shared Function RecordedSession(ByVal start As Date) As MelriZa.LoggerSessionClass
+        Dim session As New MelriZa.LoggerSessionClass(MelriZa.LogModeEnum.GENERAL, True, False, True, start)
+        session.AddPart(0, 0, Nothing)
+        Dim part As MelriZa.LoggerPartClass = session.SessionParts(0)
+        part.Channels.Rows.Add("EngineSpeed", "EngineSpeed", "ENGINE", "", "rpm", "0.0", 1, 0, 0, 4, 1, 0, 0, 16383, 2, 2, 2, False, True, False, False, True, 2, 0, 3)
+        For i As Integer = 0 To 2
+            Dim row As New MelriZa.acquisizione With {.Tempo_Date = start.AddMilliseconds(500 * i)}
+            row.init(part.conteggioCanaliLoggati)
+            row.valoriL(1) = CULng(3200 + 400 * i)
+            session.SettaDateSessioneEparte(row)
+            part.WriteBinaryDataToCurrentPart(row)
+        Next
+        Return session
+    End Function
+
+    Private Shared Function OpenLog(ByVal file As String) As ElneTix.PartClass
+        ' The log reader fills its list of open sessions, which its program makes at start.
+        ElneTix.SessionAndPartStaticClass.Sessioni_Apertura_Main = New List(Of ElneTix.SessionClass)
+        Dim sessions As List(Of ElneTix.SessionClass) = Nothing
+        Assert.True(ElneTix.SessionAndPartStaticClass.LoadSessionsAndParts(Nothing, Nothing, False, 0, file, sessions, 0, ""))
+        Return Assert.Single(Assert.Single(sessions).parti)
+    End Function
+
+    Private Shared Function ChannelValues(ByVal channel As ElneTix.MemoryBasedChannel) As Double()
+        Dim values(-1) As Double
+        Assert.True(channel.GetValues(values))
+        Return values
+    End Function
+
+    <Fact>
+    Public Sub LogIsWrittenToEblAndMdfAndReadBack()
+        Dim start As New Date(2026, 12, 16, 9, 15, 0)
+        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "melriza-log-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(folder)
+        Try
+            Dim session As MelriZa.LoggerSessionClass = RecordedSession(start)
+            Dim ebl As String = IO.Path.Combine(folder, "RUN.EBL")
+            Dim mdf As String = IO.Path.Combine(folder, "RUN.MDF")
+            Assert.True(session.ScriviFileBinarioComplessivo(ebl))
+            Assert.True(session.ScriviFileMDFComplessivo(mdf))
+
+            For Each file As String In {ebl, mdf}
+                Dim part As ElneTix.PartClass = OpenLog(file)
+                Dim speed As Integer = Enumerable.Range(0, part.Channels.Rows.Count).Single(Function(c) CStr(part.Channels.Rows(c)("Name")) = "EngineSpeed")
+                Assert.Equal(New Double() {800, 900, 1000}, ChannelValues(part.CoordinatePuntiCanale(speed)))
+                Assert.Equal(New Double() {0, 0.5, 1}, ChannelValues(part.CanaleTempi(speed)))
+            Next
+        Finally
+            IO.Directory.Delete(folder, True)
+        End Try
+    End Sub
 End Class
