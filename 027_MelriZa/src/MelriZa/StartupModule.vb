@@ -22,6 +22,12 @@ Module StartupModule
         AppContext.AppContext.ModalDialogForm = New CalneZa.AboutBox(My.Application.Info)
         AppContext.AppContext.GridFilterService = New TalvaLor.CalibrationModifier(AppContext.AppContext.RemoteDeviceManager, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), ApplicationID)
         AppContext.AppContext.Devices = TalvaLor.EvneZa.GetIps(False)
+        ' The profile (the registry's UserName without its .USR; DEFAULT when none), under which the
+        ' settings and the workspace are kept.
+        ClientHelpers.ClientUtilityModule.LastDeviceName = CStr(RegistryUtilityModule.GetJalriRiaSettingRegistryValue("UserName", "DEFAULT"))
+        If ClientHelpers.ClientUtilityModule.LastDeviceName.ToUpper().EndsWith(".USR") Then ClientHelpers.ClientUtilityModule.LastDeviceName = ClientHelpers.ClientUtilityModule.LastDeviceName.Substring(0, ClientHelpers.ClientUtilityModule.LastDeviceName.Length - 4)
+        If ClientHelpers.ClientUtilityModule.LastDeviceName = "" Then ClientHelpers.ClientUtilityModule.LastDeviceName = "DEFAULT"
+        LoadOptions()
         ' One free window slot (AllocateDisplaySlot reuses or grows them).
         MelriZaCommonModule.FormStates = {New DisplayFormStateClass()}
         AppContext.AppContext.RunningFromExe = True
@@ -32,6 +38,45 @@ Module StartupModule
     Public Sub ConnectCommunicationLine()
         ApplicationRuntime.PollingModule.ConnectToServer(AppContext.AppContext.Devices(0))
         MelriZaCommonModule.IsGridVisible = AppContext.AppContext.Devices(0).Connected
+    End Sub
+    ''' <summary>A profile setting as the options form saves it; defaultValue when it was never saved.</summary>
+    Private Function ProfileSetting(ByVal section As String, ByVal element As String, ByVal defaultValue As Integer) As Integer
+        Dim found As Boolean
+        Dim value As String = AppContext.AppContext.DeviceCatalog.Carica_Settaggi(AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, ClientHelpers.ClientUtilityModule.LastDeviceName, section, element, found)
+        Return If(found, CInt(Val(value)), defaultValue)
+    End Function
+
+    ''' <summary>The options the options form (frmSetCom) saved in the profile and the program's settings, read back at the start.</summary>
+    Private Sub LoadOptions()
+        MelriZaCommonModule.LearnEnabled = ProfileSetting("Learn", "Enabled", 0)
+        MelriZaCommonModule.DisplayPreviewEnable = ProfileSetting("DisplayPreviewImage", "Enabled", 0)
+        MelriZaCommonModule.DisplayPreviewImageMaxSize = ProfileSetting("DisplayPreviewImage", "MaxSize", 150)
+        MelriZaCommonModule.DockedTabsEnabled = ProfileSetting("DockedTabs", "Enabled", 0)
+        MelriZaCommonModule.EditorShowAllBP = ProfileSetting("EditorShowAllBP", "Enabled", 0)
+        MelriZaCommonModule.EditorDynamicEditPoint = ProfileSetting("Editor_Dynamic_Edit_Point", "Enabled", 0)
+        MelriZaCommonModule.ConfirmChangesOnline = ProfileSetting("ConfirmCalibrationArrayChange_Online", "Enabled", 0)
+        MelriZaCommonModule.ConfirmChangesOffline = ProfileSetting("ConfirmCalibrationArrayChange_Offline", "Enabled", 0)
+        MelriZaCommonModule.ValueSliderEnabled = ProfileSetting("ValueSlider", "Enabled", 0)
+        MelriZaCommonModule.SliderValueMaxChangeStep = ProfileSetting("SliderValueMaxChangeStep", "Value", 0)
+        MelriZaCommonModule.ImmediateValueChanges = ProfileSetting("MouseOrSliderDrivenChangesToAValueInTheEditBoxAreAppliedImmediately", "Enabled", 0)
+        MelriZaCommonModule.QuickPropertyAccessEnabled = ProfileSetting("QuickPropertyAccess", "Enabled", 0)
+        MelriZaCommonModule.DefaultDatabaseSynchronizationMode = ProfileSetting("DefaultDatabaseSynchronizationMode", "Enabled", 0)
+        MelriZaCommonModule.DisablePotAfterStore = ProfileSetting("DisablePotAfterStore", "Enabled", 0)
+        MelriZaCommonModule.PotSideGridColumns = ProfileSetting("Pot", "SideGridColumnCount", MelriZaCommonModule.PotSideGridColumns)
+        ' The knob box: serial (0) or TCP (1) on its port.
+        App.KnobControl.KnobController.ConnectionMode = ProfileSetting("ExternalKnobs", "Type", 0)
+        App.KnobControl.KnobController.TcpPort = ProfileSetting("ExternalKnobs", "Port", 2020)
+        App.KnobControl.KnobController.IsEnabled = True
+        With AppContext.AppContext.GeneralSettings
+            MelriZaCommonModule.ComPort = CInt(Val(.GetGeneralSetting("SerialPortAddress", "0").settingValue))
+            MelriZaCommonModule.BaudRate = CInt(Val(.GetGeneralSetting("SerialPortBaudRate", "0").settingValue))
+            MelriZaCommonModule.AsapComPort = CInt(Val(.GetGeneralSetting("ASAPSerialPortAddress", "0").settingValue))
+            MelriZaCommonModule.AsapBaudRate = CInt(Val(.GetGeneralSetting("ASAPSerialPortBaudRate", "0").settingValue))
+            MelriZaCommonModule.SerialPortsEnable = .GetGeneralSetting("SerialPortsEnable", Boolean.FalseString).settingValue = Boolean.TrueString
+            RuntimeOptions.LOG_SAVE_CUSTOM = .GetGeneralSetting("CustomLogFileName", Boolean.FalseString).settingValue = Boolean.TrueString
+            RuntimeOptions.CancellaChannelsTagNotInRecording = .GetGeneralSetting("RemoveDuplicateChannelsFromRecording", Boolean.FalseString).settingValue = Boolean.TrueString
+            ApplicationRuntime.PollingModule.UseAsyncReads = .GetGeneralSetting("Async", Boolean.FalseString).settingValue = Boolean.TrueString
+        End With
     End Sub
 End Module
 End Namespace
