@@ -123,4 +123,23 @@ Public Class MelriZaRuntimeTests
             IO.Directory.Delete(folder, True)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub MissingOrDamagedPageFileOpensNoPage()
+        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "melriza-page-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(folder)
+        Dim damaged As String = IO.Path.Combine(folder, "DAMAGED.WDB")
+        IO.File.WriteAllBytes(damaged, {1, 2, 3, 4, 5, 6, 7, 8})
+        MelriZaCommonModule.FormStates = {New MelriZa.DisplayFormStateClass()}
+        Using main As New MelriZa.frmMDI()
+            Try
+                For Each page As String In {IO.Path.Combine(folder, "MISSING.WDB"), damaged}
+                    Assert.Equal(-1, App.DeviceStatus.CalibrationTools.OpenDeviceWindow(page, True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, "page"))
+                    Assert.DoesNotContain(MelriZaCommonModule.FormStates, Function(state) state.Loaded)
+                Next
+            Finally
+                IO.Directory.Delete(folder, True)
+            End Try
+        End Using
+    End Sub
 End Class

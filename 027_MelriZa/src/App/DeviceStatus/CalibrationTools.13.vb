@@ -2,7 +2,7 @@ Imports MelriZa
 Imports W7kHE9rWcbWLx9JQ3mTM
 Namespace App.DeviceStatus
 Partial Friend Module CalibrationTools
-    Public list_nomi_Canale As List(Of String)
+    Public list_nomi_Canale As New List(Of String)
     Public CalibrationDescriptor As String
     Public AlphaLevel As Byte
     Public CalibrationSourceName As String
