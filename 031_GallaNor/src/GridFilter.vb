@@ -1,7 +1,7 @@
 ''' <summary>
-''' Works on the grid of a calibration map (a calibration window's grid): one column per breakpoint
-''' of axis 1 and one row per breakpoint of axis 2, their values in the column and row headers.
-''' Cells are addressed 0-based (row, column) and breakpoints 1-based; 0 means none.
+''' Works on the grid of a calibration map (a calibration window's grid): row 0 holds the breakpoints
+''' of axis 1 and column 0 those of axis 2, so cell (row, column) is the value at breakpoints (bp2, bp1),
+''' both 1-based; 0 means none.
 ''' </summary>
 Public Class GridFilter
 
@@ -15,15 +15,14 @@ Public Class GridFilter
         Me.Grid = grid
     End Sub
 
-    ''' <summary>Sets bp1Count columns and bp2Count rows; info is the corner header's text.</summary>
-    Public Sub SetBPsCount(ByVal bp1Count As Integer, ByVal bp2Count As Integer, ByVal info As String)
+    ''' <summary>Sets bp2Count rows and bp1Count columns beside the axes' row and column; info is the corner header's text.</summary>
+    Public Sub SetBPsCount(ByVal bp2Count As Integer, ByVal bp1Count As Integer, ByVal info As String)
         If bp1Count < 0 OrElse bp2Count < 0 Then Exit Sub
-        If bp1Count = 0 Then Grid.Rows.Clear()
-        Grid.ColumnCount = bp1Count
+        Grid.ColumnCount = bp1Count + 1
         For Each col As DataGridViewColumn In Grid.Columns
             col.SortMode = DataGridViewColumnSortMode.NotSortable
         Next
-        If bp1Count > 0 Then Grid.RowCount = bp2Count
+        Grid.RowCount = bp2Count + 1
         Grid.TopLeftHeaderCell.Value = info
     End Sub
 
@@ -62,19 +61,19 @@ Public Class GridFilter
     ''' <summary>Every cell of breakpoint bp2 (a row) in the colour.</summary>
     Public Sub SetAllBp1CellOfBp2ForeColor(ByVal bp2 As Integer, ByVal color As Color)
         For col As Integer = 0 To Grid.ColumnCount - 1
-            SetFilteredCellForeColor(bp2 - 1, col, color)
+            SetFilteredCellForeColor(bp2, col, color)
         Next
     End Sub
 
     ''' <summary>Every cell of breakpoint bp1 (a column) in the colour.</summary>
     Public Sub SetAllBp2CellOfBp1ForeColor(ByVal bp1 As Integer, ByVal color As Color)
         For row As Integer = 0 To Grid.RowCount - 1
-            SetFilteredCellForeColor(row, bp1 - 1, color)
+            SetFilteredCellForeColor(row, bp1, color)
         Next
     End Sub
 
     Public Sub SetBp1ForeColor(ByVal bp1 As Integer, ByVal color As Color)
-        If bp1 >= 1 AndAlso bp1 <= Grid.ColumnCount Then Grid.Columns(bp1 - 1).HeaderCell.Style.ForeColor = color
+        If bp1 >= 1 AndAlso bp1 < Grid.ColumnCount Then Grid.Columns(bp1).HeaderCell.Style.ForeColor = color
     End Sub
 
     ''' <summary>The headers of the object's breakpoints lose their selection colour.</summary>
@@ -88,63 +87,63 @@ Public Class GridFilter
     End Sub
 
     Public Function GetBp1HeaderText(ByVal bp1 As Integer) As String
-        If bp1 < 1 OrElse bp1 > Grid.ColumnCount Then Return ""
-        Return Grid.Columns(bp1 - 1).HeaderText
+        If bp1 < 1 OrElse bp1 >= Grid.ColumnCount Then Return ""
+        Return Grid.Columns(bp1).HeaderText
     End Function
     Public Sub SetBp1HeaderText(ByVal bp1 As Integer, ByVal text As String)
-        If bp1 >= 1 AndAlso bp1 <= Grid.ColumnCount Then Grid.Columns(bp1 - 1).HeaderText = text
+        If bp1 >= 1 AndAlso bp1 < Grid.ColumnCount Then Grid.Columns(bp1).HeaderText = text
     End Sub
     Public Function GetBp2HeaderText(ByVal bp2 As Integer) As String
-        If bp2 < 1 OrElse bp2 > Grid.RowCount Then Return ""
-        Return CStr(If(Grid.Rows(bp2 - 1).HeaderCell.Value, ""))
+        If bp2 < 1 OrElse bp2 >= Grid.RowCount Then Return ""
+        Return CStr(If(Grid.Rows(bp2).HeaderCell.Value, ""))
     End Function
     Public Sub SetBp2HeaderText(ByVal bp2 As Integer, ByVal text As String)
-        If bp2 >= 1 AndAlso bp2 <= Grid.RowCount Then Grid.Rows(bp2 - 1).HeaderCell.Value = text
+        If bp2 >= 1 AndAlso bp2 < Grid.RowCount Then Grid.Rows(bp2).HeaderCell.Value = text
     End Sub
 
     Public Function GetBp1IsVisible(ByVal bp1 As Integer) As Boolean
-        Return bp1 >= 1 AndAlso bp1 <= Grid.ColumnCount AndAlso Grid.Columns(bp1 - 1).Visible
+        Return bp1 >= 1 AndAlso bp1 < Grid.ColumnCount AndAlso Grid.Columns(bp1).Visible
     End Function
     Public Sub SetBp1Visible(ByVal bp1 As Integer, ByVal visible As Boolean)
-        If bp1 >= 1 AndAlso bp1 <= Grid.ColumnCount Then Grid.Columns(bp1 - 1).Visible = visible
+        If bp1 >= 1 AndAlso bp1 < Grid.ColumnCount Then Grid.Columns(bp1).Visible = visible
     End Sub
     Public Function GetBp2IsVisible(ByVal bp2 As Integer) As Boolean
-        Return bp2 >= 1 AndAlso bp2 <= Grid.RowCount AndAlso Grid.Rows(bp2 - 1).Visible
+        Return bp2 >= 1 AndAlso bp2 < Grid.RowCount AndAlso Grid.Rows(bp2).Visible
     End Function
     Public Sub SetBp2Visible(ByVal bp2 As Integer, ByVal visible As Boolean)
-        If bp2 >= 1 AndAlso bp2 <= Grid.RowCount Then
-            If Not visible AndAlso Grid.CurrentCell IsNot Nothing AndAlso Grid.CurrentCell.RowIndex = bp2 - 1 Then Grid.CurrentCell = Nothing
-            Grid.Rows(bp2 - 1).Visible = visible
+        If bp2 >= 1 AndAlso bp2 < Grid.RowCount Then
+            If Not visible AndAlso Grid.CurrentCell IsNot Nothing AndAlso Grid.CurrentCell.RowIndex = bp2 Then Grid.CurrentCell = Nothing
+            Grid.Rows(bp2).Visible = visible
         End If
     End Sub
     Public Function GetBp1IsDisplayed(ByVal bp1 As Integer) As Boolean
-        Return bp1 >= 1 AndAlso bp1 <= Grid.ColumnCount AndAlso Grid.Columns(bp1 - 1).Displayed
+        Return bp1 >= 1 AndAlso bp1 < Grid.ColumnCount AndAlso Grid.Columns(bp1).Displayed
     End Function
     Public Function GetBp2IsDisplayed(ByVal bp2 As Integer) As Boolean
-        Return bp2 >= 1 AndAlso bp2 <= Grid.RowCount AndAlso Grid.Rows(bp2 - 1).Displayed
+        Return bp2 >= 1 AndAlso bp2 < Grid.RowCount AndAlso Grid.Rows(bp2).Displayed
     End Function
 
     Public Function GetFirstDisplayedBp1() As Integer
-        Return Grid.FirstDisplayedScrollingColumnIndex + 1
+        Return Grid.FirstDisplayedScrollingColumnIndex
     End Function
     Public Sub SetFirstDisplayedBp1(ByVal bp1 As Integer)
-        If bp1 >= 1 AndAlso bp1 <= Grid.ColumnCount AndAlso Grid.Columns(bp1 - 1).Visible Then Grid.FirstDisplayedScrollingColumnIndex = bp1 - 1
+        If bp1 >= 1 AndAlso bp1 < Grid.ColumnCount AndAlso Grid.Columns(bp1).Visible Then Grid.FirstDisplayedScrollingColumnIndex = bp1
     End Sub
     Public Function GetFirstDisplayedBp2() As Integer
-        Return Grid.FirstDisplayedScrollingRowIndex + 1
+        Return Grid.FirstDisplayedScrollingRowIndex
     End Function
     Public Sub SetFirstDisplayedBp2(ByVal bp2 As Integer)
-        If bp2 >= 1 AndAlso bp2 <= Grid.RowCount AndAlso Grid.Rows(bp2 - 1).Visible Then Grid.FirstDisplayedScrollingRowIndex = bp2 - 1
+        If bp2 >= 1 AndAlso bp2 < Grid.RowCount AndAlso Grid.Rows(bp2).Visible Then Grid.FirstDisplayedScrollingRowIndex = bp2
     End Sub
 
-    ''' <summary>The current cell's breakpoints (1-based); 0 and 0 when there is none.</summary>
-    Public Sub GetCurrentCellBPsIndexes(ByRef bp1 As Integer, ByRef bp2 As Integer)
+    ''' <summary>The current cell's breakpoints (1-based; its row and column); 0 and 0 when there is none.</summary>
+    Public Sub GetCurrentCellBPsIndexes(ByRef bp2 As Integer, ByRef bp1 As Integer)
         If Grid.CurrentCell Is Nothing Then
             bp1 = 0
             bp2 = 0
         Else
-            bp1 = Grid.CurrentCell.ColumnIndex + 1
-            bp2 = Grid.CurrentCell.RowIndex + 1
+            bp1 = Grid.CurrentCell.ColumnIndex
+            bp2 = Grid.CurrentCell.RowIndex
         End If
     End Sub
 
@@ -153,8 +152,8 @@ Public Class GridFilter
     End Sub
 
     Public Sub SetCurrentCellByBPs(ByVal bp2 As Integer, ByVal bp1 As Integer)
-        If ValidCell(bp2 - 1, bp1 - 1) AndAlso Grid.Rows(bp2 - 1).Visible AndAlso Grid.Columns(bp1 - 1).Visible Then
-            Grid.CurrentCell = Grid.Rows(bp2 - 1).Cells(bp1 - 1)
+        If ValidCell(bp2, bp1) AndAlso Grid.Rows(bp2).Visible AndAlso Grid.Columns(bp1).Visible Then
+            Grid.CurrentCell = Grid.Rows(bp2).Cells(bp1)
         End If
     End Sub
 
@@ -188,8 +187,8 @@ Public Class GridFilter
         selected.Clear()
         For Each cell As DataGridViewCell In Grid.SelectedCells
             Dim bps As CalneZa.EvneZa.GridBPsIndexes
-            bps.Bp2Index_Base1 = cell.RowIndex + 1
-            bps.Bp1Index_Base1 = cell.ColumnIndex + 1
+            bps.Bp2Index_Base1 = cell.RowIndex
+            bps.Bp1Index_Base1 = cell.ColumnIndex
             selected.Add(bps)
         Next
     End Sub
@@ -198,14 +197,14 @@ Public Class GridFilter
         Grid.ClearSelection()
         If selected Is Nothing Then Exit Sub
         For Each bps As CalneZa.EvneZa.GridBPsIndexes In selected
-            If ValidCell(bps.Bp2Index_Base1 - 1, bps.Bp1Index_Base1 - 1) Then Grid.Rows(bps.Bp2Index_Base1 - 1).Cells(bps.Bp1Index_Base1 - 1).Selected = True
+            If ValidCell(bps.Bp2Index_Base1, bps.Bp1Index_Base1) Then Grid.Rows(bps.Bp2Index_Base1).Cells(bps.Bp1Index_Base1).Selected = True
         Next
     End Sub
 
     ''' <summary>Cells in rows before bp2 or columns before bp1 (the hidden ones) lose their selection.</summary>
     Public Sub DeselectCellsOnInvisibleCoordinates(ByVal bp2 As Integer, ByVal bp1 As Integer)
         For Each cell As DataGridViewCell In Grid.SelectedCells.Cast(Of DataGridViewCell).ToList()
-            If cell.RowIndex + 1 < bp2 OrElse cell.ColumnIndex + 1 < bp1 OrElse Not Grid.Rows(cell.RowIndex).Visible OrElse Not Grid.Columns(cell.ColumnIndex).Visible Then cell.Selected = False
+            If cell.RowIndex < bp2 OrElse cell.ColumnIndex < bp1 OrElse Not Grid.Rows(cell.RowIndex).Visible OrElse Not Grid.Columns(cell.ColumnIndex).Visible Then cell.Selected = False
         Next
     End Sub
 

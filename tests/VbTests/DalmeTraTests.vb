@@ -30,10 +30,12 @@ Public Class DalmeTraStart
         EvneZa.CaricaFileMenu("DalmeTra", CalibrationEditor.ApplicationModule.SettingsDataSet)
         EvneZa.CaricaFileMenu("MelsaVik", CalibrationEditor.ApplicationModule.CalibrationDataSet)
         CalibrationEditor.ApplicationModule.SharedData = New EvmeLor
+        CalibrationEditor.ApplicationModule.CalibrationEditor = New TalvaLor.CalibrationModifier(Nothing, AppWindowState.CalibrationProgressMonitor.EditorWindowName, 1)
         AppState.CalibrationGlobals.LanguageCode = "L" & AppState.CalibrationGlobals.LanguageId
         ' The profile shipped in the data folder (the registry's may name another test's).
         FileChangeNotifier.AppSettingsKeys.UserName = "DEFAULT"
         CalibrationEditor.ApplicationModule.InitializeImages()
+        CalibrationEditor.ApplicationModule.Carica_PermettiRampe()
         CalibrationEditor.ApplicationModule.ResetCalibrationState()
         ' The start's four calibration slots.
         ReDim AppState.CalibrationGlobals.Calibrations(3)
@@ -41,7 +43,12 @@ Public Class DalmeTraStart
         For i As Integer = 0 To 3
             AppState.CalibrationGlobals.Calibrations(i) = New TalvaLor.Calibration(0, Nothing, False, CalibrationEditor.ApplicationModule.SharedData, Nothing, CalibrationEditor.ApplicationModule.CurrentAlterDevice, FileChangeNotifier.AppSettingsKeys.SettingsKey)
         Next
-        AppState.CalibrationGlobals.CalibrationMenus(0) = New DalmeTra.CalibC(0, Nothing)
+        ' Two calibration windows with their tool bars, no compare (as the window module opens them).
+        For i As Integer = 0 To 1
+            AppState.CalibrationGlobals.CalibrationMenus(i) = New DalmeTra.CalibC(i, Nothing)
+            AppState.CalibrationGlobals.CalibrationMenus(i).ConfiguraBarra()
+            AppState.CalibrationGlobals.Calibrations(i).finestra_confronto = -1
+        Next
     End Sub
 
     ''' <summary>A designer control of the window (they are the window's own, not public).</summary>
@@ -109,55 +116,12 @@ Public Class DalmeTraTests
         End Using
     End Sub
 
-    ''' <summary>The template's device with one 16-byte calibration table (a K1 constant at its start), selected in the window.</summary>
-    Private Shared Sub UseCalibrationDevice()
-        Dim device As New DataSet
-        device.ReadXml(Path.Combine("Templates", "template.XML"))
-        AddRow(device, "Groups", "ID=G1", "VarNameL0=Group", "VarNameL1=Group")
-        AddRow(device, "CalibrationValues", "FactoryName=K1", "CalibrationTypeID=MAIN", "Address=0x1000", "VarNameL0=K1", "VarNameL1=K1", "DescL0=K1", "DescL1=K1", "Type=1", "NByte=2", "NByteSingleValue=2", "Signed=false",
-               "Var_ScalingID=IDENTITY", "Var_Min=0", "Var_Max=65535", "Var_MinEdit=0", "Var_MaxEdit=65535", "Var_Format=0", "GroupID=G1", "Exportable=true", "OffsetByte=0", "OffsetBit=0", "NBit=0", "NBits=0", "SubType=0", "ASAPName=K1")
-        AddRow(device, "MemoryMap", "XA_AMMStartAddress=0x1000", "XA_AMMStopAddress=0x100F", "XAV_SizeValue=16", "ID=TAB", "CalibrationType=1", "Counter=0", "ToDeviceVia=0", "Editable=true", "LearnEnable=false", "MaxShutDownTime=0", "FuelLearnValueSize=0", "mSecPauseAfterACK=0", "XA_FlashStartAddress=", "Binary_Format=true", "ReadableByApplication=true")
-        AddRow(device, "CalibrationTypes", "ID=MAIN", "Category=1", "Address=0x1000")
-        AddRow(device, "Microchip", "MC_LSBMSB=true")
-        ' The other kinds of calibration object, none of them in this table.
-        For Each kind As String In {"CalibrationLimits", "CalibrationCurves", "CalibrationMaps", "CalibrationSharedAxes", "CalibrationCuboids"}
-            If Not device.Tables.Contains(kind) Then device.Tables.Add(kind)
-            device.Tables(kind).Columns.Add("CalibrationTypeID")
-        Next
-        Directory.CreateDirectory(Path.Combine("DEVICE", "ENGINE.DEV"))
-        device.WriteXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
-        CalibrationEditor.ApplicationModule.SharedData.LoadDeviceList(Nothing, Nothing, CalibrationEditor.ApplicationModule.CurrentAlterDevice, "TEST", False, False, False)
-        ' As the window's opening leaves it: type 1 (main calibration), no notes.
-        With AppState.CalibrationGlobals.Calibrations(0)
-            .Device_selezionato_fullPathDeviceName = .CalibECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(0)
-            .BasicCalibrationInfo.TabelType = 0
-            .Requested_Calibration_Type_assignment = 1
-            .Notes = ""
-        End With
-    End Sub
-
-    Private Shared Sub AddRow(ByVal data As DataSet, ByVal table As String, ByVal ParamArray values As String())
-        If Not data.Tables.Contains(table) Then data.Tables.Add(table)
-        Dim row As DataRow = data.Tables(table).NewRow()
-        For Each value As String In values
-            Dim parts As String() = value.Split("="c)
-            If Not data.Tables(table).Columns.Contains(parts(0)) Then data.Tables(table).Columns.Add(parts(0), If(Boolean.TryParse(parts(1), Nothing), GetType(Boolean), If(Integer.TryParse(parts(1), Nothing), GetType(Integer), GetType(String))))
-            row(parts(0)) = parts(1)
-        Next
-        data.Tables(table).Rows.Add(row)
-    End Sub
-
-    Private Shared Function Opened(ByVal file As String) As Byte()
-        Assert.True(CalibrationFiles.CalibrationLoader.OpenCalibrationFile(0, "", False, Path.GetFullPath(file)))
-        Return AppState.CalibrationGlobals.Calibrations(0).Tabella_array_0based.Take(AppState.CalibrationGlobals.Calibrations(0).BasicCalibrationInfo.num_bytes_tabella).ToArray()
-    End Function
-
     <Fact>
     Public Sub CalibrationOpensFromTabAndSavesAsTabxAndBinByExtension()
-        UseCalibrationDevice()
+        DalmeTraDevice.UseCalibrationDevice()
         File.WriteAllText("MAP.TAB", "   1   2   3   4   5   6   7   8" & vbCrLf & "   9  10  11  12  13  14  15  16" & vbCrLf)
         Dim expected As Byte() = Enumerable.Range(1, 16).Select(Function(b) CByte(b)).ToArray()
-        Assert.Equal(expected, Opened("MAP.TAB"))
+        Assert.Equal(expected, DalmeTraDevice.Opened("MAP.TAB"))
         Dim cancelled As Boolean
         App.Calibration.CalibrationGridHelper.SaveCalibrationTableToFile(0, Path.GetFullPath("OUT.TABX"), False, cancelled)
         App.Calibration.CalibrationGridHelper.SaveCalibrationTableToFile(0, Path.GetFullPath("OUT.BIN"), False, cancelled)
@@ -169,9 +133,9 @@ Public Class DalmeTraTests
 
     <Fact>
     Public Sub SaveAsAnUnknownExtensionWritesNoFile()
-        UseCalibrationDevice()
+        DalmeTraDevice.UseCalibrationDevice()
         File.WriteAllText("MAP.TAB", "   1   2   3   4   5   6   7   8" & vbCrLf & "   9  10  11  12  13  14  15  16" & vbCrLf)
-        Opened("MAP.TAB")
+        DalmeTraDevice.Opened("MAP.TAB")
         Dim cancelled As Boolean
         App.Calibration.CalibrationGridHelper.SaveCalibrationTableToFile(0, Path.GetFullPath("OUT.XYZ"), False, cancelled)
         Assert.False(File.Exists("OUT.XYZ"))

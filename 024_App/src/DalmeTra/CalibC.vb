@@ -214,7 +214,7 @@ Partial Public Class CalibC
     End Sub
 
     Public Sub ElencoGruppiEOggettiTreeDEV_SelectionChanged_Code()
-        CalibrationGridHelper.OnTreeNodeSelected(myWindowIndex, False, False)
+        CalibrationGridHelper.OnTreeNodeSelected(myWindowIndex, False, True)
     End Sub
 
     Private Sub ElencoGruppiEOggettiTreeDEV_AfterSelect(ByVal sender As Object, ByVal e As TreeViewEventArgs) Handles ElencoGruppiEOggettiTreeDEV.AfterSelect

@@ -183,10 +183,14 @@ Partial Module ComparisonHelpers
     Public Function ConfrontaOggetto(ByVal calIndex As Integer, ByVal silent As Boolean, ByVal objectIndex As Integer, ByRef matchIndex As Integer) As Boolean
         Return CercaOggettoCorrispondente_e_Save_in_temp(calIndex, silent, objectIndex, matchIndex)
     End Function
-    ''' <summary>Both windows show their compare marks again after a change in one of them.</summary>
+    ''' <summary>Both windows' trees show their compare marks again after their cells were coloured
+    ''' (the cells themselves are coloured by the caller, so this calls no refresh of the cells).</summary>
     Public Sub UpdateChangeMarkers(ByVal calIndex As Integer, ByVal compareIndex As Integer, ByVal objectIndex As Integer, ByVal changed As Boolean)
-        If calIndex > -1 Then RefreshCompareView(calIndex, False, False)
-        If compareIndex > -1 Then RefreshCompareView(compareIndex, False, False)
+        For Each index As Integer In {calIndex, compareIndex}
+            If index > -1 AndAlso Global.Calibration.Comparison.ComparisonHelpers.HasComparison(index) AndAlso CalibrationMenus(index).ElencoGruppiEOggettiTreeDEV.Nodes.Count > 0 Then
+                Global.Calibration.Comparison.ComparisonHelpers.ColorMatchingNodes(index, CalibrationMenus(index).ElencoGruppiEOggettiTreeDEV.Nodes(0), True)
+            End If
+        Next
     End Sub
 End Module
 End Namespace

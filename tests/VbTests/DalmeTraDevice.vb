@@ -1,0 +1,57 @@
+Imports System.IO
+Imports Xunit
+
+''' <summary>The calibration editor's test device (024), for the tests of its jobs.</summary>
+Public Module DalmeTraDevice
+    ''' <summary>The template's device with one 16-byte calibration table, selected in the window: a K1
+    ''' constant at its start, then a 2 x 3 map of bytes (its 3 and 2 breakpoints, then its values).</summary>
+    Public Sub UseCalibrationDevice()
+        Dim device As New DataSet
+        device.ReadXml(Path.Combine("Templates", "template.XML"))
+        device.Tables("CalibrationScalings").Rows(0)("Type") = 1
+        AddRow(device, "Groups", "ID=G1", "VarNameL0=Group", "VarNameL1=Group")
+        AddRow(device, "CalibrationValues", "FactoryName=K1", "CalibrationTypeID=MAIN", "Address=0x1000", "VarNameL0=K1", "VarNameL1=K1", "DescL0=K1", "DescL1=K1", "Type=1", "NByte=2", "NByteSingleValue=2", "Signed=false",
+               "Var_ScalingID=IDENTITY", "Var_Min=0", "Var_Max=65535", "Var_MinEdit=0", "Var_MaxEdit=65535", "Var_Format=0", "GroupID=G1", "Exportable=true", "OffsetByte=0", "OffsetBit=0", "NBit=0", "NBits=0", "SubType=0", "ASAPName=K1")
+        Dim map As New List(Of String) From {"FactoryName=M1", "CalibrationTypeID=MAIN", "Address=0x1002", "VarNameL0=M1", "VarNameL1=M1", "DescL0=M1", "DescL1=M1", "Type=3", "NByte=11", "NByteSingleValue=1", "Signed=false",
+               "EquiSpaced=false", "GroupID=G1", "Exportable=true", "OffsetByte=2", "OffsetBit=0", "ASAPName=M1", "Var_Unit=-", "BreakPoint1_Count=3", "BreakPoint2_Count=2"}
+        For Each axis As String In {"Var_", "BreakPoint1_", "BreakPoint2_"}
+            map.AddRange({axis & "Label=" & axis, axis & "ScalingID=IDENTITY", axis & "Format=0", axis & "Unit=-", axis & "Min=0", axis & "Max=255", axis & "MinEdit=0", axis & "MaxEdit=255", axis & "ReferenceChannel="})
+        Next
+        AddRow(device, "CalibrationMaps", map.Distinct().ToArray())
+        AddRow(device, "MemoryMap", "XA_AMMStartAddress=0x1000", "XA_AMMStopAddress=0x100F", "XAV_SizeValue=16", "ID=TAB", "CalibrationType=1", "Counter=0", "ToDeviceVia=0", "Editable=true", "LearnEnable=false", "MaxShutDownTime=0", "FuelLearnValueSize=0", "mSecPauseAfterACK=0", "XA_FlashStartAddress=", "Binary_Format=true", "ReadableByApplication=true")
+        AddRow(device, "CalibrationTypes", "ID=MAIN", "Category=1", "Address=0x1000")
+        AddRow(device, "Microchip", "MC_LSBMSB=true")
+        ' The other kinds of calibration object, none of them in this table.
+        For Each kind As String In {"CalibrationLimits", "CalibrationCurves", "CalibrationSharedAxes", "CalibrationCuboids"}
+            If Not device.Tables.Contains(kind) Then device.Tables.Add(kind)
+            device.Tables(kind).Columns.Add("CalibrationTypeID")
+        Next
+        Directory.CreateDirectory(Path.Combine("DEVICE", "ENGINE.DEV"))
+        device.WriteXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
+        CalibrationEditor.ApplicationModule.SharedData.LoadDeviceList(Nothing, Nothing, CalibrationEditor.ApplicationModule.CurrentAlterDevice, "TEST", False, False, False)
+        ' As the window's opening leaves it: type 1 (main calibration), no notes.
+        With AppState.CalibrationGlobals.Calibrations(0)
+            .Device_selezionato_fullPathDeviceName = .CalibECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(0)
+            .BasicCalibrationInfo.TabelType = 0
+            .Requested_Calibration_Type_assignment = 1
+            .Notes = ""
+        End With
+    End Sub
+
+    Private Sub AddRow(ByVal data As DataSet, ByVal table As String, ByVal ParamArray values As String())
+        If Not data.Tables.Contains(table) Then data.Tables.Add(table)
+        Dim row As DataRow = data.Tables(table).NewRow()
+        For Each value As String In values
+            Dim parts As String() = value.Split("="c)
+            If Not data.Tables(table).Columns.Contains(parts(0)) Then data.Tables(table).Columns.Add(parts(0), If(Boolean.TryParse(parts(1), Nothing), GetType(Boolean), If(Integer.TryParse(parts(1), Nothing), GetType(Integer), GetType(String))))
+            row(parts(0)) = parts(1)
+        Next
+        data.Tables(table).Rows.Add(row)
+    End Sub
+
+    ''' <summary>The calibration table of window 0 after file is opened through the File open code.</summary>
+    Public Function Opened(ByVal file As String) As Byte()
+        Assert.True(CalibrationFiles.CalibrationLoader.OpenCalibrationFile(0, "", False, Path.GetFullPath(file)))
+        Return AppState.CalibrationGlobals.Calibrations(0).Tabella_array_0based.Take(AppState.CalibrationGlobals.Calibrations(0).BasicCalibrationInfo.num_bytes_tabella).ToArray()
+    End Function
+End Module
