@@ -474,7 +474,9 @@ Partial Public Class EvmeLor
 
                 If HasServer Then
 
-                    localmyreadxml_device_success = MyRemotableInterface.MyReadXML_device(ownerform, db, XMLFileName, TimeDateFromName, IsLocked,
+                    ' The server (the main menu's) gets no window: one of the calling process
+                    ' can't be handed across the remoting channel.
+                    localmyreadxml_device_success = MyRemotableInterface.MyReadXML_device(Nothing, db, XMLFileName, TimeDateFromName, IsLocked,
                                                                                           DatasetModificatoflag, local_normal_open_flag,
                                                                                           Separator,
                                                                                           checksumexists, checksumresult,

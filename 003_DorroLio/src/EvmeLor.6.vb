@@ -24,7 +24,8 @@ Partial Public Class EvmeLor
         End If
         Dim nowFile As Date
         If myserverenable Then
-            retbool = MyRemotableInterface.MyWriteXML_device_WithoutNullFields(Owner, DataSet, FileWithoutExt, nowFile, XmlMode _
+            ' No window to the server, as in MyReadXML_device_MACRO.
+            retbool = MyRemotableInterface.MyWriteXML_device_WithoutNullFields(Nothing, DataSet, FileWithoutExt, nowFile, XmlMode _
                                                       , OelCopyForeignKey, stringIsDirty, stringIsReadonly, securityLevel, opParamVirtualIsBanned, opversion, opFirstFlag, opSecondFlag)
             ' The cache is updated only after a successful write, so it never records a dataset
             ' that failed to save.

@@ -6,7 +6,6 @@ Public Class MMSplashScreen
     Private Sub MMSplashScreen_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         ApplicationTitle.Text = My.Application.Info.Title
         Version.Text = "Version " & My.Application.Info.Version.ToString
-        EctMain.MainMenuStartup.SplashShown = True
         CloseTimer.Enabled = True
     End Sub
 

@@ -325,7 +325,7 @@ Module MainMenuStartup
 
             If ToolLauncher.IsToolEnabled(8) = False Then
                 ToolLauncher.SetToolMenuEnabled("ECTASAP3", True)
-                CalibrationEditorModule.ClearClientEdits(8)
+                CalibrationEditorModule.ClearClientEdits(0)
             End If
 
             ' Same relaunch rule for ASAP3.

@@ -86,8 +86,28 @@ Module WorkspaceManager
 		
 		' bNoMsgBox True suppresses the unknown-profile message during the import.
 		ImportWorkspaceData(file_name,bNoMsgBox)
+		StartWorkspaceTools()
 		
 		MainMenuForm.Visible = True		
+	End Sub
+
+	''' <summary>
+	''' Starts each tool the imported workspace names (the flags ImportWorkspaceData sets), with the
+	''' workspace as the tool's "~Import_" file, which the tool reads at its start.
+	''' </summary>
+	Public Sub StartWorkspaceTools()
+		StartWorkspaceTool("Display", MainMenuStartup.IsUpdating, Sub() ToolLauncher.LaunchDisplays(""))
+		StartWorkspaceTool("CalibrationEditor", MainMenuStartup.DeviceListLoaded, Sub() ToolLauncher.LaunchCalibrationEditor(""))
+		StartWorkspaceTool("MemoryInterface", MainMenuStartup.IsCalibrationEditing, Sub() ToolLauncher.LaunchMemInterface(""))
+		StartWorkspaceTool("Asap3", MainMenuStartup.SplashShown, Sub() ToolLauncher.LaunchAsap3(""))
+	End Sub
+
+	Private Sub StartWorkspaceTool(ByVal ToolID As String, ByRef Requested As Boolean, ByVal Launch As Action)
+		Dim SourceFile As String = CalneZa.GetWorkspaceDirectory() & "\~" & TempFileSuffix
+		If Requested = False Or File.Exists(SourceFile) = False Then Exit Sub
+		Requested = False
+		File.Copy(SourceFile, CalneZa.GetWorkspaceDirectory() & "\~Import_" & ToolID, True)
+		Launch()
 	End Sub
 	
 	Public Sub ImportWorkspaceData(ByVal file_name As String, Byval bNoMsgBox As Boolean)

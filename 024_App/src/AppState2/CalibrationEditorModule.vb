@@ -162,12 +162,12 @@ Namespace AppState2
                 RefreshCalibrationDevices()
             End If
 
-            ' State 2 switches the startup mode, moves to state 3 and ends this tick. Later
-            ' requests wait for the next tick.
-            Select Case AppWindowState.CalibrationProgressMonitor.StartupState
+            ' State 2 tells the main menu the editor runs, moves to state 3 and ends this tick.
+            ' Later requests wait for the next tick.
+            Select Case AppWindowState.CalibrationProgressMonitor.CloseMode
                 Case 2
                     AppWindowState.CalibrationProgressMonitor.SetStartupMode(1)
-                    AppWindowState.CalibrationProgressMonitor.StartupState = 3
+                    AppWindowState.CalibrationProgressMonitor.CloseMode = 3
                     Exit Sub
                 Case Else
                     'DoNothing

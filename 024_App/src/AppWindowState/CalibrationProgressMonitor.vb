@@ -15,9 +15,11 @@ Module CalibrationProgressMonitor
     Public ReceivedMessage As New EvneZa.PassaggioDatiEditazioneCalibrazione
     ''' <summary>10 suspend, 1 and 2 resume the communication (0: none pending).</summary>
     Public ConnectionCommand As Integer
+    ''' <summary>
+    ''' The notice to the main menu: 1 asked (the main menu runs), 2 the start is done, 3 told it
+    ''' runs, 4 told it closed.
+    ''' </summary>
     Public CloseMode As Integer
-    Public StartupState As Integer
-    Public StartupPhase As Integer
     Public PendingAction As Integer
     Public RequestedWindowState As Short
     Public RequestedLanguage As Short
@@ -45,7 +47,6 @@ Module CalibrationProgressMonitor
     Public F8LogicRequested As Boolean
     Public WorkspaceRestoreEnabled As Boolean = True
     Public CurrentWindowState As Integer
-    Public RestartAndRestore As Integer
 
     ''' <summary>The editor's name toward the device list and the other tools' notices.</summary>
     Public Function GetDevicesPath() As String
@@ -73,12 +74,10 @@ Module CalibrationProgressMonitor
         ResyncPending = True
     End Sub
 
+    ''' <summary>Tells the main menu that the editor runs (1) or has closed (0).</summary>
     Public Sub SetStartupMode(ByVal mode As Integer)
-        StartupPhase = mode
-    End Sub
-
-    Public Sub SetRestartAndRestore(ByVal value As Integer)
-        RestartAndRestore = value
+        Dim hwnd As IntPtr = ProcessAndWindowModule.GetWindowHandleFromWindowName(vbNullString, "ELVENO_ECTDN_MAINMENU_MSG_MANAGER")
+        If hwnd <> IntPtr.Zero Then MessageModule.SuperSendMessage(hwnd, CommonModuleAC.WM_ECTDN_NOTIFY, MessageModule.Message_Group.MSGGRP_CALIB_EDITOR, mode)
     End Sub
 
     Public Sub UpdateWindowState(ByVal state As Integer)

@@ -595,8 +595,8 @@ Module ApplicationModule
 
     My.Forms.MainWindow.Enabled = True
     ' Only phase 1 advances to 2. Any other phase value is left unchanged.
-    If (AppWindowState.CalibrationProgressMonitor.StartupPhase = 1) Then
-      AppWindowState.CalibrationProgressMonitor.StartupPhase = 2
+    If (AppWindowState.CalibrationProgressMonitor.CloseMode = 1) Then
+      AppWindowState.CalibrationProgressMonitor.CloseMode = 2
     End If
 
     ' ExportPending is raised immediately before the export call, and the main menu is enabled

@@ -202,9 +202,9 @@ Friend Class MainForm
 
         WorkspaceStorage.DeleteTempWorkspaceFiles()
 
-        ' CloseMode 3 is turned into 4 here, after restart and restore state has been set to 0.
+        ' CloseMode 3 is turned into 4 here, after the main menu has been told the editor closed.
         If CalibrationProgressMonitor.CloseMode = 3 Then
-            CalibrationProgressMonitor.SetRestartAndRestore(0)
+            CalibrationProgressMonitor.SetStartupMode(0)
             CalibrationProgressMonitor.CloseMode = 4
         End If
         ' Must run before SharedData is disposed below, since the setting is written through it.

@@ -227,9 +227,12 @@ Partial Public Class CalibC
         StripGrafico.Refresh()
     End Sub
 
-    ''' <summary>The info bar shows whether this window's calibration is on line.</summary>
+    ''' <summary>
+    ''' The info bar shows whether this window's calibration is on line: an ECU page while the
+    ''' editor is on line (RefreshCommunicationHighlights calls this for each loaded window).
+    ''' </summary>
     Public Sub EvidenziaComunicazioneInInfoBar_finestra()
-        ApplicationState.CalibrationWindowModule.RefreshCommunicationHighlights()
+        InfoStatusStrip.BackColor = If(AppState2.CalibrationEditorModule.IsOnline And AppState.CalibrationGlobals.Calibrations(myWindowIndex).BasicCalibrationInfo.TabelType = 1, Color.PaleGreen, SystemColors.Control)
     End Sub
 
     ''' <summary>A sort of the tree's columns: the selection is shown again.</summary>

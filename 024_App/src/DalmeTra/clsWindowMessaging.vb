@@ -4,8 +4,9 @@ Imports AppWindowState
 
 Namespace DalmeTra
 ''' <summary>
-''' The editor's message window, named so the main menu and the other tools find it. Each message
-''' only records its value in CalibrationProgressMonitor; ProcessPendingActions acts on them.
+''' The editor's message window, named so the main menu and the other tools find it. Every message
+''' but the workspace and close requests only records its value in CalibrationProgressMonitor;
+''' ProcessPendingActions acts on them.
 ''' </summary>
 Public Class clsWindowMessaging
     Inherits NativeWindow
@@ -41,6 +42,11 @@ Public Class clsWindowMessaging
             Case CommonModuleAC.WM_ECTDN_WINDOWSTATE
                 CalibrationProgressMonitor.RequestedWindowState = CShort(m.WParam.ToInt32())
                 CalibrationProgressMonitor.WindowStateChangeRequested = True
+            Case CommonModuleAC.WM_ECTDN_SAVE_WORKSPACE
+                ' The main menu waits for the export file, so it is written at once.
+                CalibrationWorkspace.WorkspaceStorage.ExportWorkspace()
+            Case CommonModuleAC.WM_ECTDN_CLOSE
+                AppForms.AppRoot.MainForms.MainWindow.Close()
             Case CommonModuleAC.WM_ECTDN_RESET_DEVICE_LIST, CommonModuleAC.WM_ECTDN_RELOAD_DEVICE
                 CalibrationProgressMonitor.DeviceListChanged = True
             Case CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONGRAPHICPARAMETERCHANGED
