@@ -9,8 +9,11 @@ Namespace AppWindowState
 Module CalibrationProgressMonitor
     ''' <summary>The editor's message window, by which the other tools find it.</summary>
     Public Const EditorWindowName As String = "ELVENO_ECTDN_CALIBRATION_MSG_MANAGER"
-    ''' <summary>Client ID of the editor in a calibration notice (wParam = base + ID).</summary>
-    Private Const EditorClientID As Integer = 1
+    ''' <summary>
+    ''' Client ID of the editor in a calibration notice (wParam = base + ID): its slot in the main
+    ''' menu's calibration sessions (1 is the main menu's own).
+    ''' </summary>
+    Private Const EditorClientID As Integer = 2
 
     Public ReceivedMessage As New EvneZa.PassaggioDatiEditazioneCalibrazione
     ''' <summary>10 suspend, 1 and 2 resume the communication (0: none pending).</summary>
