@@ -95,7 +95,7 @@ Module WorkspaceManager
 	''' Starts each tool the imported workspace names (the flags ImportWorkspaceData sets), with the
 	''' workspace as the tool's "~Import_" file, which the tool reads at its start.
 	''' </summary>
-	Public Sub StartWorkspaceTools()
+	Private Sub StartWorkspaceTools()
 		StartWorkspaceTool("Display", MainMenuStartup.IsUpdating, Sub() ToolLauncher.LaunchDisplays(""))
 		StartWorkspaceTool("CalibrationEditor", MainMenuStartup.DeviceListLoaded, Sub() ToolLauncher.LaunchCalibrationEditor(""))
 		StartWorkspaceTool("MemoryInterface", MainMenuStartup.IsCalibrationEditing, Sub() ToolLauncher.LaunchMemInterface(""))
