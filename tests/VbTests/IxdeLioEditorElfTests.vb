@@ -7,7 +7,7 @@ Public Class IxdeLioEditorElfTests
     Implements IClassFixture(Of IxdeLioData)
 
     Private ReadOnly data As IxdeLioData
-    Private Shared ReadOnly Root As String = Path.GetFullPath(Path.Combine(AppContext.BaseDirectory, "..", "..", ".."))
+    Private Shared ReadOnly Root As String = Path.GetFullPath(Path.Combine(System.AppContext.BaseDirectory, "..", "..", ".."))
 
     Public Sub New(ByVal data As IxdeLioData)
         Me.data = data
