@@ -46,10 +46,19 @@ Partial Public Class ArrayContainerControl
         End Select
     End Sub
 
+    ''' <summary>The wait cursor on the grid while a change is carried through the array (InAttesaFalse: the plain one again).</summary>
+    Private Sub InAttesaTrue(ByVal griglia As Control)
+        griglia.Cursor = Cursors.WaitCursor
+    End Sub
+
+    Private Sub InAttesaFalse(ByVal griglia As Control)
+        griglia.Cursor = Cursors.Default
+    End Sub
+
     Public Sub TYPES_LIST_SelectedIndexChanged_Code(ByRef TYPES_Code As Integer)
 
         ' Changes that arrive while shared data is loading are ignored.
-        If OggettiCondivisi.Caricamento Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
@@ -77,32 +86,32 @@ Partial Public Class ArrayContainerControl
                     Select Case _codTipo
                         Case 1 'Curve
                             'riflettere le modifiche anche su bp3
-                            AggiornaVariabiliModificabiliBpArray(CurveBreakPoint1Axis(), "BreakPoint1_")
-                            MostraVariabiliModificabili(CurveBreakPoint1Axis())
-                            DataGridVariabili_Utilizzo(CurveBreakPoint1Axis())
+                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.CalibrationArrayRecordset, "BreakPoint1_")
+                            MostraVariabiliModificabili(ArrayGlobals.CalibrationArrayRecordset)
+                            DataGridVariabili_Utilizzo(ArrayGlobals.CalibrationArrayRecordset)
                         Case 2 'Mappe
                             'riflettere le modifiche anche su bp4
-                            AggiornaVariabiliModificabiliBpArray(MapBreakPoint1Axis(), "BreakPoint1_")
-                            MostraVariabiliModificabili(MapBreakPoint1Axis())
-                            DataGridVariabili_Utilizzo(MapBreakPoint1Axis())
+                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.BreakPoint1_MapRecordset, "BreakPoint1_")
+                            MostraVariabiliModificabili(ArrayGlobals.BreakPoint1_MapRecordset)
+                            DataGridVariabili_Utilizzo(ArrayGlobals.BreakPoint1_MapRecordset)
                             'riflettere le modifiche anche su bp5
-                            AggiornaVariabiliModificabiliBpArray(MapBreakPoint2Axis(), "BreakPoint2_")
-                            MostraVariabiliModificabili(MapBreakPoint2Axis())
-                            DataGridVariabili_Utilizzo(MapBreakPoint2Axis())
+                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.BreakPoint2_MapRecordset, "BreakPoint2_")
+                            MostraVariabiliModificabili(ArrayGlobals.BreakPoint2_MapRecordset)
+                            DataGridVariabili_Utilizzo(ArrayGlobals.BreakPoint2_MapRecordset)
 
                         Case 3 'Cuboidi
                             'riflettere le modifiche anche su bp1
-                            AggiornaVariabiliModificabiliBpArray(CuboidBreakPoint1Axis(), "BreakPoint1_")
-                            MostraVariabiliModificabili(CuboidBreakPoint1Axis())
-                            DataGridVariabili_Utilizzo(CuboidBreakPoint1Axis())
+                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.BreakPoint1_CuboidRecordset, "BreakPoint1_")
+                            MostraVariabiliModificabili(ArrayGlobals.BreakPoint1_CuboidRecordset)
+                            DataGridVariabili_Utilizzo(ArrayGlobals.BreakPoint1_CuboidRecordset)
                             'riflettere le modifiche anche su bp2
-                            AggiornaVariabiliModificabiliBpArray(CuboidBreakPoint2Axis(), "BreakPoint2_")
-                            MostraVariabiliModificabili(CuboidBreakPoint2Axis())
-                            DataGridVariabili_Utilizzo(CuboidBreakPoint2Axis())
+                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.BreakPoint2_CuboidRecordset, "BreakPoint2_")
+                            MostraVariabiliModificabili(ArrayGlobals.BreakPoint2_CuboidRecordset)
+                            DataGridVariabili_Utilizzo(ArrayGlobals.BreakPoint2_CuboidRecordset)
                             'riflettere le modifiche anche su bp3
-                            AggiornaVariabiliModificabiliBpArray(CuboidBreakPoint3Axis(), "BreakPoint3_")
-                            MostraVariabiliModificabili(CuboidBreakPoint3Axis())
-                            DataGridVariabili_Utilizzo(CuboidBreakPoint3Axis())
+                            AggiornaVariabiliModificabiliBpArray(ArrayGlobals.BreakPoint3_CuboidRecordset, "BreakPoint3_")
+                            MostraVariabiliModificabili(ArrayGlobals.BreakPoint3_CuboidRecordset)
+                            DataGridVariabili_Utilizzo(ArrayGlobals.BreakPoint3_CuboidRecordset)
                     End Select
 
                     RefreshNavigator()
@@ -121,7 +130,7 @@ Partial Public Class ArrayContainerControl
     End Sub
 
     Private Sub eliminaLinkAGruppo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles eliminaLinkAGruppo.Click
-        If OggettiCondivisi.Caricamento Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
@@ -142,7 +151,7 @@ Partial Public Class ArrayContainerControl
     End Sub
 
     Private Sub AggiungiLinkAGruppo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AggiungiLinkAGruppo.Click
-        If OggettiCondivisi.Caricamento Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
@@ -182,15 +191,14 @@ Partial Public Class ArrayContainerControl
     End Sub
 
     Private Sub Validazione_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Validazione.Click
-        If OggettiCondivisi.Caricamento Then
+        If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
 
         ' Pressing validate switches automatic validation on and updates the explorer checkbox to
         ' match; this handler never switches it off.
-        If Not OggettiCondivisi.AutoValidation Then
-            OggettiCondivisi.AutoValidation = True
-            frmDeviceEditor.AutomaticValidationIsEnabled.Checked = OggettiCondivisi.AutoValidation
+        If Not frmDeviceEditor.AutomaticValidationIsEnabled.Checked Then
+            frmDeviceEditor.AutomaticValidationIsEnabled.Checked = True
         End If
 
         Select Case _codTipo

@@ -12,12 +12,12 @@ Partial Public Class ChannelsControl
   Public Sub UpdateChannel(ByVal ownerform As Form)
     ' A reload only runs when nothing is pending. The copy below is followed by AcceptChanges on
     ' the whole dataset, which would fold any unsaved edit into the baseline.
-    If HasChanges() Or DeviceDataSet.HasChanges Then Exit Sub
+    If HasPendingModifications() Or DeviceDataSet.HasChanges Then Exit Sub
     Dim HHSet As New DataSet
     Dim ritrasmissioneSenzadomandare As Boolean
-    If IO.File.Exists(ECT_SharedData.GetDevice_PathAndCompleteName(VariabiliLocali.DeviceId)) Then
-      If ECT_SharedData.MyReadXML_device_MACRO(MainForm, remoteDeviceManagement, AlterDeviceMode, _
-                                                 HHSet, ECT_SharedData.GetDevice_PathAndCompleteName(VariabiliLocali.DeviceId), ritrasmissioneSenzadomandare, 0, _
+    If IO.File.Exists(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice)) Then
+      If SharedVars.ECTDevicesXMLClassObj.MyReadXML_device_MACRO(frmDeviceEditor, SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, _
+                                                 HHSet, SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice), ritrasmissioneSenzadomandare, 0, _
                                                  False, False, 0, 0, Not (DeviceOpeningExistingMode), False, False, False) Then ' legge da disco il dataset
         If HHSet.Tables.Contains("Channels") Then
           Dim MemTab As DataTable = HHSet.Tables("Channels")
@@ -29,7 +29,7 @@ Partial Public Class ChannelsControl
               If CInt(DeviceDataSet.Tables("Channels").Rows(MYRecCount).Item("TabAdr")) = TabAdrCanaleCorrente Then
                 CopiaDataRow(rows(0), DeviceDataSet.Tables("Channels").Rows(MYRecCount)) ' aggiorna le eventuali modifiche
                 DeviceDataSet.AcceptChanges()
-                HasChangesCh(False)
+                SetChangedflag(False)
                 If TabAdrCanaleCorrente = IndiceRecordCanaleCorrenteBase0 Then VisualizzaCanale(TabAdrCanaleCorrente + 1, False)
                 Exit For
               End If
@@ -53,14 +53,14 @@ Partial Public Class ChannelsControl
   Private Sub CHANNELS_ALL_CellEndEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles CHANNELS_ALL.CellEndEdit
     If bindingEnabled Then
       RiportaValoriControlliSuDataRow(CHANNELS_ALL)
-      HasChangesCh(True)
+      SetChangedflag(True)
       ' A checkbox edit is committed at once, so the save buttons and the channel data are
       ' refreshed. Other cells only update which controls are enabled.
       If CType(sender, DataGridView).Rows(e.RowIndex).Cells(e.ColumnIndex).GetType.Name = "DataGridViewCheckBoxCell" Then
-        AggiornaPulsantiSalvataggio(HasChanges())
-        AggiornaDatiCanale()
+        frmDeviceEditor.MakeSaveButtonsAvailable(False)
+        VisualizzaCanale(IndiceRecordCanaleCorrenteBase0, True)
       Else
-        EnableDisableControls()
+        PulsanteAbilitazionePulsantiCanale(IndiceRecordCanaleCorrenteBase0)
       End If
       CheckAllPropertiesModify(CHANNELS_ALL)
     End If
@@ -71,7 +71,7 @@ Partial Public Class ChannelsControl
   End Sub
 
   Private Sub CHANNELS_ALL_RowEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles CHANNELS_ALL.RowEnter
-    If bindingEnabled Then SelezionaRigaCanale(e.RowIndex)
+    If bindingEnabled Then VisualizzaCanale(e.RowIndex)
   End Sub
 
 #Region " Menu "
@@ -144,8 +144,8 @@ Partial Public Class ChannelsControl
           ' AcceptChanges clears the row states, so after it the control's own HasChangesCh flag
           ' is the only thing that keeps the rescale pending for saving.
           DeviceDataSet.Tables("Channels").AcceptChanges()
-          HasChangesCh(True)
-          EnableDisableControls()
+          SetChangedflag(True)
+          PulsanteAbilitazionePulsantiCanale(IndiceRecordCanaleCorrenteBase0)
         End If
         Windows.Forms.Cursor.Current = Cursors.Default
 
@@ -154,7 +154,7 @@ Partial Public Class ChannelsControl
         CheckAllPropertiesModify(CHANNELS_ALL)
 
         Dim temp As Integer
-        temp = EstraiIndiceRecordCanaleCorrente() ' salva l'indice del canale corrente
+        temp = IndiceRecordCanaleCorrenteBase0 ' salva l'indice del canale corrente
         VisualizzaCanale(temp, False)
 
       End If
@@ -179,7 +179,7 @@ Partial Public Class ChannelsControl
       If Me.Visible Then
         AdattaGriglia(CHANNELS_ALL, Me)
         ' CurrentRow is Nothing when the grid has no rows.
-        If CHANNELS_ALL.CurrentRow IsNot Nothing Then SelezionaRigaCanale(CHANNELS_ALL.CurrentRow.Index)
+        If CHANNELS_ALL.CurrentRow IsNot Nothing Then VisualizzaCanale(CHANNELS_ALL.CurrentRow.Index)
       End If
     End If
   End Sub
@@ -215,7 +215,7 @@ Partial Public Class ChannelsControl
     frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageScalings") ' passa subito alla scheda degli scaling
     For RowCount As Integer = 0 To GetScalingsControl().ScalingsNavigator.BindingSource.Count - 1 ' ricerca dello scaling
       Dim Riga As DataRow = CType(GetScalingsControl().ScalingsNavigator.BindingSource.List(RowCount), DataRowView).Row
-      If CStr(Riga("ID")) = EstraiCodiceScaling(DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0), "Channel_") Then
+      If CStr(Riga("ID")) = StringaNonNull(DeviceDataSet.Tables("Channels").Rows(GetChannelsControl().IndiceRecordCanaleCorrenteBase0), "Channel_ScalingID") Then
         GetScalingsControl().ScalingsNavigator.BindingSource.Position = RowCount
         Exit For
       End If
@@ -249,11 +249,11 @@ Partial Public Class ChannelsControl
     Next
     DeviceDataSet.Tables("Channels").Clear()
         CopyTables(key, DeviceDataSet.Tables("Channels"), "")
-    HasChangesCh(True)
+    SetChangedflag(True)
     ' As in the rescale, the rebuilt table is accepted as a baseline, and HasChangesCh(True) is
     ' what marks the new order as still to be saved.
     DeviceDataSet.Tables("Channels").AcceptChanges()
-    EnableDisableControls()
+    PulsanteAbilitazionePulsantiCanale(IndiceRecordCanaleCorrenteBase0)
     frmDeviceEditor.Enabled = True
   End Sub
 
@@ -324,7 +324,7 @@ Partial Public Class ChannelsControl
   End Sub
 
   Private Sub ChannelsNavigator_TSSizeChecker_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ChannelsNavigator_TSSizeChecker.Click
-    Dim IndexToReload As Integer = EstraiIndiceRecordCanaleCorrente()
+    Dim IndexToReload As Integer = IndiceRecordCanaleCorrenteBase0
     RiportaValoriControlliSuDataRow(GetChannelsControl().CHANNELS_ALL)
     ' The control stays hidden while the current channel is rebuilt, and is shown again only at
     ' the end.
@@ -339,7 +339,7 @@ Partial Public Class ChannelsControl
     Else
       IndiceRecordCanaleCorrenteBase0 = -1
     End If
-    EnableDisableControls()
+    PulsanteAbilitazionePulsantiCanale(IndiceRecordCanaleCorrenteBase0)
     CheckAllPropertiesModify(GetChannelsControl().CHANNELS_ALL)
     CorreggiRappresentazioneVerticalScrollBarDataGridView(GetChannelsControl().CHANNELS_ALL)
     GetChannelsControl().Visible = True
@@ -362,7 +362,7 @@ Partial Public Class ChannelsControl
           Next
           If found = False Then
             RiportaValoriControlliSuDataRow(CHANNELS_ALL)
-            AggiungiLinkAGruppo(ChannelsNavigator, CHANNELS_Groups, ID_Group, "")
+            ModifyVarGroupLink(ChannelsNavigator, CHANNELS_Groups, ID_Group, "")
             ' After the link list changes, the delete button follows whether any row is still
             ' selected.
             CHANNELS_eliminaLinkAGruppo.Enabled = CHANNELS_Groups.SelectedRows.Count > 0
@@ -380,7 +380,7 @@ Partial Public Class ChannelsControl
           RiportaValoriControlliSuDataRow(CHANNELS_ALL)
           ' The same routine serves removal: the add ID is left empty, and the selected group's ID
           ' goes in the second argument.
-          AggiungiLinkAGruppo(ChannelsNavigator, CHANNELS_Groups, "", CType(CHANNELS_Groups.Rows(CHANNELS_Groups.SelectedCells(0).RowIndex).Cells("ID").Value, String))
+          ModifyVarGroupLink(ChannelsNavigator, CHANNELS_Groups, "", CType(CHANNELS_Groups.Rows(CHANNELS_Groups.SelectedCells(0).RowIndex).Cells("ID").Value, String))
           CHANNELS_eliminaLinkAGruppo.Enabled = CHANNELS_Groups.SelectedRows.Count > 0
           CheckAllPropertiesModify(CHANNELS_ALL)
         End If

@@ -6,22 +6,22 @@ Partial Friend Class frmDeviceEditor
 
 	Private Sub ShowTooltipFormat(ByVal sender As Object, ByVal e As System.EventArgs)
 		Dim tb As TextBox = sender
-		Dim t As String = ToolTipFormat.GetToolTip(tb)
+		Dim t As String = ToolTip1.GetToolTip(tb)
 		' The tooltip stays up for 30000 ms, that is 30 seconds.
-		ToolTipFormat.Show(t, tb, 30000)
+		ToolTip1.Show(t, tb, 30000)
 	End Sub
 	Private Sub HideTooltipFormat(ByVal sender As Object, ByVal e As System.EventArgs)
 		Dim tb As TextBox = sender
-		ToolTipFormat.Hide(tb)
+		ToolTip1.Hide(tb)
 	End Sub
 	
-	Private Sub DeviceEditor_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs)
+	Private Sub DeviceEditor_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
 		SendDebugMessage(3, "STARTCLOSING" & Str(My.Computer.Clock.TickCount / 1000))
 		
 		' Keep the incoming Cancel value so that a cancel set before this handler still holds when
 		' the user agrees to close.
 		Dim IsChangedOrig As Boolean = e.Cancel
-		If Not ConfirmAbandonDevice() Then
+		If Not ChiusuraProgetto() Then
 			e.Cancel = True
 			' Clearing the exit request stops an application-wide exit from going on once the user
 			' keeps the device open.
@@ -32,13 +32,13 @@ Partial Friend Class frmDeviceEditor
 		SendDebugMessage(3, "ENDCLOSING" & Str(My.Computer.Clock.TickCount / 1000))
 	End Sub
 
-	Private Sub DeviceEditor_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs)
+	Private Sub DeviceEditor_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
 		SendDebugMessage(3, "STARTCLOSED" & Str(My.Computer.Clock.TickCount / 1000))
 		EditorControl.SetDeviceEditorOpen(False)
 
 		' Settings are written with code page 1252. They must be saved before SettingsData is
 		' disposed below.
-		AppSettings.DataHelper.MyWriteXML_general(AppSettings.SettingsFolder, AppSettings.SettingsData, AppSettings.GetSettingsFileName(), XmlWriteMode.WriteSchema, False, 1252)
+		SharedVars.ECTDevicesXMLClassObj.MyWriteXML_general(AppSettings.SettingsFolder, AppSettings.SettingsData, AppSettings.GetSettingsFileName(), XmlWriteMode.WriteSchema, False, 1252)
 		SendDebugMessage(3, "WRITESETTINGS1" & Str(My.Computer.Clock.TickCount / 1000))
 		
 		AppSettings.SettingsData.Dispose()
@@ -56,7 +56,7 @@ Partial Friend Class frmDeviceEditor
 
 		' Changes raised while the editor is still initialising are ignored, so filling the lists
 		' writes nothing.
-		If Not EditorStatus.InitCompleted Then Exit Sub
+		If Not StartupModule.ApplicationReady Then Exit Sub
 		
 		treeActLine = "CAN"
 		If BitRateKer.SelectedIndex >= 0 Then
@@ -108,10 +108,10 @@ Partial Friend Class frmDeviceEditor
 					DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("BitRate_Kernel") = CStr(bitRate)
 					' BitRate_Kernel is set first because the calculation is handed the whole data
 					' set after that write.
-					DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("Applied_BitRate_Kernel") = CStr(AppSettings.DataHelper.Applied_BitRate_Kernel_Calculation(DeviceDataSet))
+					DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("Applied_BitRate_Kernel") = CStr(SharedVars.ECTDevicesXMLClassObj.Applied_BitRate_Kernel_Calculation(DeviceDataSet))
 					EditorControl.UpdateGenerationStartStop()
 					
-					DataViewWriter.SET_WriteDataView(DeviceData.DeviceDataView, writeResult)
+					SetChangedflag(True)
 				End If
 			End If
 
@@ -141,7 +141,7 @@ Partial Friend Class frmDeviceEditor
 
 		Dim writeResult As Boolean
 
-		If Not EditorStatus.InitCompleted Then Exit Sub
+		If Not StartupModule.ApplicationReady Then Exit Sub
 		
 		treeActLine = "CAN"
 		If BitRateApp.SelectedIndex >= 0 Then
@@ -187,9 +187,9 @@ Partial Friend Class frmDeviceEditor
 					DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("BitRate") = CStr(bitRate)
 					' BitRate is stored before Applied_BitRate is calculated, for the same reason
 					' as in UpdateKernelBitRate.
-					DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("Applied_BitRate") = CStr(AppSettings.DataHelper.Applied_BitRate_Application_Calculation(DeviceDataSet))
+					DeviceDataSet.Tables("CommunicationLineSettings").Rows(0).Item("Applied_BitRate") = CStr(SharedVars.ECTDevicesXMLClassObj.Applied_BitRate_Application_Calculation(DeviceDataSet))
 					
-					DataViewWriter.SET_WriteDataView(DeviceData.DeviceDataView, writeResult)
+					SetChangedflag(True)
 					
 					EditorControl.UpdateGenerationStartStop()
 					

@@ -64,7 +64,7 @@ Partial Public Class FrmELFSymbolsCheck
             ' Collects the per-language names, descriptions and ASAPName. If they are all empty,
             ' or the user answers No, they are all overwritten with the new name. A Yes leaves
             ' them as they are here.
-            For i As Integer = 0 To Progetto.UltimaLingua
+            For i As Integer = 0 To SharedVars.extern_UltimoIndicelingua
                 If row.Table.Columns.Contains("VarNameL" & Trim(Str(i))) Then tmpvalue &= CStr(CurrentTableGrid.CurrentRow.Cells("VarNameL" & Trim(Str(i))).Value)
                 If row.Table.Columns.Contains("DescL" & Trim(Str(i))) Then tmpvalue &= CStr(CurrentTableGrid.CurrentRow.Cells("DescL" & Trim(Str(i))).Value)
                 If row.Table.Columns.Contains("ASAPName") Then tmpvalue &= CStr(CurrentTableGrid.CurrentRow.Cells("ASAPName").Value)
@@ -73,12 +73,12 @@ Partial Public Class FrmELFSymbolsCheck
             Dim DoNonUpdateAll As Boolean = False
             If tmpvalue <> "" Then
                 Dim items_auto(-1) As String
-                If ECTBox.CustomMsgBox(TonalitaFrasi.TitoloDomanda, TonalitaFrasi.RinominareCampiCheContenganoVar, TabCorrente.TitoloFinestra, MsgBoxStyle.YesNo, 82, items_auto) = MsgBoxResult.No Then DoNonUpdateAll = True
+                If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 82, items_auto) = MsgBoxResult.No Then DoNonUpdateAll = True
             Else
                 DoNonUpdateAll = True
             End If
             If DoNonUpdateAll = True Then
-                For i As Integer = 0 To Progetto.UltimaLingua
+                For i As Integer = 0 To SharedVars.extern_UltimoIndicelingua
                     If row.Table.Columns.Contains("VarNameL" & Trim(Str(i))) Then row("VarNameL" & Trim(Str(i))) = NewName.Text
                     If row.Table.Columns.Contains("DescL" & Trim(Str(i))) Then row("DescL" & Trim(Str(i))) = NewName.Text
                     If row.Table.Columns.Contains("ASAPName") Then row("ASAPName") = NewName.Text
@@ -131,7 +131,7 @@ Partial Public Class FrmELFSymbolsCheck
             End If
         End If
 
-        Select Case TabCorrente.Tabella.TableName
+        Select Case CurrentTable.TableName
             Case "Channels"
                 Dim KnownVar As Boolean = VariabileConosciuta(CStr(row("FactoryName")))
                 Dim OldType As Integer = CInt(row("Type"))
@@ -364,7 +364,7 @@ Partial Public Class FrmELFSymbolsCheck
             DataElementChild = New ElfClass.ELFChildType With {.NewName = ""}
             Dim depth_parent As Boolean = True
             Dim depth_ainiziare As Integer = 2
-            Dim currentTableInModify As String = TabCorrente.Tabella.TableName
+            Dim currentTableInModify As String = CurrentTable.TableName
             Select Case currentTableInModify
                 Case "Channels"
                     depth_ainiziare = 8
@@ -374,7 +374,7 @@ Partial Public Class FrmELFSymbolsCheck
                     depth_parent = False
             End Select
 
-            Progetto.FileElf.Naviga2(NomeDtb, depth_parent, depth_ainiziare, PItemFind, LocFactoryName, DataElementChild)
+            ElfClassObject.Naviga2(NomeDtb, depth_parent, depth_ainiziare, PItemFind, LocFactoryName, DataElementChild)
 
             If PItemFind = -1 Then
                 Return True
@@ -489,7 +489,7 @@ Partial Public Class FrmELFSymbolsCheck
                 NByteSingleValue = NByte
                 If NByteSingleValue > 0 Then TotalArrayElements = CInt(NByte / NByteSingleValue)
 
-                If TabCorrente.Tabella.TableName = "Channels" Then
+                If CurrentTable.TableName = "Channels" Then
                     Dim rowcanale As DataRow = CType(MyObjectsNavigator.BindingSource.Current, DataRowView).Row
                     ' A type 1024 channel is stored as 1-byte elements, so its element count
                     ' equals NByte.

@@ -45,7 +45,7 @@ Partial Public Class FrmELFSymbolsCheck
     Friend WithEvents BreakPoint2_CountPlusValue As DevComponents.DotNetBar.LabelX
     Friend WithEvents ValueCountResult As DevComponents.DotNetBar.LabelX
     Friend WithEvents NByteSingleValueMultiplier As DevComponents.DotNetBar.LabelX
-    Friend WithEvents SuperEqual As Label
+    Friend WithEvents SuperEqual As DevComponents.DotNetBar.LabelX
     Friend WithEvents SizeResult As DevComponents.DotNetBar.LabelX
     Friend WithEvents TypeLayout As TableLayoutPanel
     Friend WithEvents Label_Type As Label
@@ -56,6 +56,8 @@ Partial Public Class FrmELFSymbolsCheck
     Friend WithEvents TableLayoutPanel2 As TableLayoutPanel
     Friend WithEvents Label2 As Label
     Friend WithEvents GroupBox2 As GroupBox
+    Friend WithEvents multibyte As DevComponents.DotNetBar.LabelX
+    Friend WithEvents Label_Equispaced As Label
 
     ''' <summary>
     ''' Until assigned, the flags are False, the index is 0, and the lists and arrays are Nothing,
@@ -74,6 +76,15 @@ Partial Public Class FrmELFSymbolsCheck
     Private _sourceBytes As Byte()
     Private _destinationBytes As Byte()
     Private _errorIndexes As Integer()
+
+    ''' <summary>The device table whose names the form checks against the ELF and fills from it (Channels, CalibrationValues ...).</summary>
+    Public CurrentTable As DataTable
+    ''' <summary>The calibration type (its ID) whose objects are checked, "" for all; its address range bounds the ELF variables offered.</summary>
+    Public SelectedTable As String = ""
+    Private SelectedTableStartAddress As Long
+    Private SelectedTableEndAddress As Long = Long.MaxValue
+    Private ShowTabAdrFieldInGrid As Boolean
+    Private RealTimeSearchEnabled As Boolean
 
     ''' <summary>
     ''' Public constants are compiled as literals into calling code. A changed value reaches other

@@ -25,11 +25,11 @@ Public Class GroupsControl
         InitializeComponent()
         ' The handler is attached to the hosted text box, taken from RICERCATO_Group.Control.
         AddHandler RICERCATO_Group.Control.PreviewKeyDown, AddressOf Ricerca_PreviewKeyDown
-        RICERCATO_Group.ToolTipText = TestoSuggerimentoRicerca
+        RICERCATO_Group.ToolTipText = RicercaToolTipText
         ImpostaControllo(Me)
 
         ' Carico lingua
-        Call Carico_lingua_form(GDS_DeviceEditor.ID, SottoSequenceDeviceEditor.frmDeviceEditor, Me, "frmDeviceEditor", True)
+        Call Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, "frmDeviceEditor", True)
 
         GroupsNavigator.Visible = True
         ' These are assigned after Carico_lingua_form, so these texts are the ones shown.
@@ -37,7 +37,7 @@ Public Class GroupsControl
         Groups_Navigator_Elimina.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE", Nothing)
         Groups_Navigator_EliminaInutilizzati.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE_UNUSED", Nothing)
 
-        CentraBarraNavigazione(GroupsNavigator)
+        ImpostaNavigator(GroupsNavigator)
     End Sub
 
     ''' <summary>
@@ -46,7 +46,7 @@ Public Class GroupsControl
     ''' </summary>
     Private Sub Groups_Navigator_text_TextChanged(sender As Object, e As EventArgs) Handles Groups_Navigator_text.TextChanged
 
-        If Not FormCaricata Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         Call Aggiorna_ListaOggettiCollegatiAQuestoGruppo()
         Call Aggiorna_ListaOggettiCollegatiANessunGruppo()
@@ -91,7 +91,7 @@ Public Class GroupsControl
                 Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, DictionaryMessageEditor.MSG8, msgboxstring)
             Else
                 Ricordo.Delete()
-                Call SegnalaModificaDati(True)
+                Call SetChangedflag(True)
                 Call AggiornaVisualizzazioneDati()
                 Call OpzioniSalvaStruttura()
                 Call Aggiorna_ListaOggettiCollegatiAQuestoGruppo()
@@ -136,7 +136,7 @@ Public Class GroupsControl
         txt6 = GetLangItem("frmDeviceEditor", "TAB_MAPS", Nothing)
         txt7 = GetLangItem("frmDeviceEditor", "TAB_CUBOIDS", Nothing)
 
-        If DeviceEditorReadyToWork = True Then
+        If StartupModule.ApplicationReady = True Then
 
             If GroupsNavigator IsNot Nothing Then
                 If GroupsNavigator.BindingSource IsNot Nothing Then
@@ -163,7 +163,7 @@ Public Class GroupsControl
                                     ' Rows whose descriptor is neither empty nor
                                     ' descrittore_x_conteggioRiferimentiSuiGruppi are painted
                                     ' gray, cell by cell.
-                                    Dim weakcheck As Boolean = (it.AttributoOutput = descrittore_x_conteggioRiferimentiSuiGruppi) Or (it.AttributoOutput = "")
+                                    Dim weakcheck As Boolean = (it.AttributoOutput = CurrentCalibrationTypeID) Or (it.AttributoOutput = "")
 
                                     For Each cell As DataGridViewCell In GroupRelatedObjectsList.Rows(nriga).Cells
                                         If weakcheck = False Then
@@ -211,7 +211,7 @@ Public Class GroupsControl
             GroupRelatedObjectsList.Rows.Clear()
         End If
         ' Delete is enabled, on the first instance, only while Groups has rows not marked deleted.
-        If GetFirstInstance() IsNot Nothing Then GetFirstInstance().Groups_Navigator_Elimina.Enabled = (DeviceDataSet.Tables("Groups").Select.Length > 0)
+        If GetGroupsControl() IsNot Nothing Then GetGroupsControl().Groups_Navigator_Elimina.Enabled = (DeviceDataSet.Tables("Groups").Select.Length > 0)
 
         GroupRelatedObjectsList.Columns("FactoryName").AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
         GroupRelatedObjectsList.Columns("TableTranslatedName").Width = 70
@@ -224,7 +224,7 @@ Public Class GroupsControl
 
     Sub Aggiorna_Note()
 
-        If DeviceEditorReadyToWork = True Then
+        If StartupModule.ApplicationReady = True Then
 
             If GroupsNavigator IsNot Nothing Then
                 If GroupsNavigator.BindingSource IsNot Nothing Then
@@ -274,7 +274,7 @@ Public Class GroupsControl
         Dim Lista_Successivo As List(Of DatiRicerca) = New List(Of DatiRicerca)
         Dim nriga As Integer = -1
 
-        If DeviceEditorReadyToWork = True Then
+        If StartupModule.ApplicationReady = True Then
 
             If GroupsNavigator IsNot Nothing Then
                 If GroupsNavigator.BindingSource IsNot Nothing Then
@@ -338,7 +338,7 @@ Public Class GroupsControl
         nriga = -1
         For Each it As DatiRicerca In Lista_Successivo
             nriga += 1
-            Dim weakcheck As Boolean = (it.AttributoOutput = descrittore_x_conteggioRiferimentiSuiGruppi) Or (it.AttributoOutput = "")
+            Dim weakcheck As Boolean = (it.AttributoOutput = CurrentCalibrationTypeID) Or (it.AttributoOutput = "")
             If weakcheck = False Then
                 GroupFreeObjectsList.Rows(nriga).DefaultCellStyle.BackColor = Color.Gray
             Else
@@ -356,7 +356,7 @@ Public Class GroupsControl
         Call gestioneeditdadatagrid(GROUP_DATAGRID)
         ' Mi aspetto che venga commitata una modifica con aggiornamento di tutto
 
-        Call SegnalaModificaDati(True)
+        Call SetChangedflag(True)
         Call AggiornaVisualizzazioneDati()
         Call gestioneeditdadatagrid2(GROUP_DATAGRID)
         Call OpzioniSalvaStruttura()
@@ -418,7 +418,7 @@ Public Class GroupsControl
             Dim nuoviFiltri As String
             nuoviFiltri = "ID='" & nuovoGruppone & "'"
 
-            If TrovaRecordInBaseAFiltro("Groups", nuoviFiltri, nuovoGruppone, vecchioID) Then
+            If uTrovaRecord("Groups", nuoviFiltri, nuovoGruppone, vecchioID) Then
                 Dim msgboxstring() As String = {""}
                 Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, DictionaryMessageEditor.MSG13, msgboxstring)
                 ' On a clash, GROUP_ID is set back to the old ID and no table is changed.
@@ -456,7 +456,7 @@ Public Class GroupsControl
             Ricordi(0).BeginEdit()
             Ricordi(0).Item("ID") = nuovoGruppone
             Ricordi(0).EndEdit()
-            Call SegnalaModificaDati(True)
+            Call SetChangedflag(True)
 
         End If
         Call AggiornaVisualizzazioneDati()
@@ -475,14 +475,14 @@ Public Class GroupsControl
 
         ' The answer is upper-cased, so new IDs are stored in upper case, as the group-list
         ' comparisons expect.
-        risposta = CallKeyboardInput(GDS_DeviceEditor.ID, GDS_DeviceEditor.Sequenza, SottoSequenceDeviceEditor.frmDeviceEditor, DictionaryCommonLabels.MSG_GROUPS03, lista, "", "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_.", exist, False).ToUpper
+        risposta = Filtered_Gestione_InputBox(SharedVars, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, DictionaryCommonLabels.MSG_GROUPS03, lista, "", "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_.", exist, False).ToUpper
         ' Empty input or a set exist flag ends here with no change.
         If risposta = "" Or exist = True Then Exit Sub
         ' Controllo se esiste un gruppo con questo nome
         Dim nuoviFiltri As String
         nuoviFiltri = "ID='" & risposta & "'"
         ' An ID already in Groups is refused with the same message as in the rename.
-        If TrovaRecordInBaseAFiltro("Groups", nuoviFiltri, risposta, "") Then
+        If uTrovaRecord("Groups", nuoviFiltri, risposta, "") Then
             Dim msgboxstring() As String = {""}
             Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, DictionaryMessageEditor.MSG13, msgboxstring)
             Exit Sub
@@ -497,7 +497,7 @@ Public Class GroupsControl
 
         DeviceDataSet.Tables("Groups").Rows.Add(insRic)
 
-        Call SegnalaModificaDati(True)
+        Call SetChangedflag(True)
         Call AggiornaVisualizzazioneDati()
         Call CaricaImpostazioniDataGrid()
         Call OpzioniSalvaStruttura()
@@ -531,16 +531,16 @@ Public Class GroupsControl
 
         ' Language columns are named VarNameL plus the language index. Trim removes the leading
         ' space Str puts before positive numbers, so Str(1) yields "VarNameL1".
-        If GROUP_DATAGRID.Columns.Contains(testo & Trim(Str(LinguaInUso))) Then
+        If GROUP_DATAGRID.Columns.Contains(testo & Trim(Str(SharedVars.extern_Selected_Language))) Then
 
 
-            c = GROUP_DATAGRID.Columns(testo & Trim(Str(LinguaInUso)))
+            c = GROUP_DATAGRID.Columns(testo & Trim(Str(SharedVars.extern_Selected_Language)))
             ' In expert mode only the current language column is shown, and its header has no
             ' language suffix.
-            If AbilitaEsperto Then
+            If ModalitaAvanzata Then
                 c.HeaderText = testo2
             Else
-                c.HeaderText = testo2 & " (" & ComboLingua(LinguaInUso) & ")"
+                c.HeaderText = testo2 & " (" & SharedVars.LanguageNames(SharedVars.extern_Selected_Language) & ")"
 
             End If
 
@@ -549,19 +549,19 @@ Public Class GroupsControl
             ' conta is raised before use, so language columns take display positions from 1. With
             ' LinguaInUso = 1 and three languages, L1 is at 1, L0 at 2 and L2 at 3.
             c.DisplayIndex = conta
-            Call AdattaDimensioni(GROUP_DATAGRID.Columns(testo & Trim(Str(LinguaInUso))), c)
+            Call AdattaDimensioni(GROUP_DATAGRID.Columns(testo & Trim(Str(SharedVars.extern_Selected_Language))), c)
 
         End If
         Dim I As Integer
 
-        For I = 0 To UBound(ComboLingua)
-            If I = LinguaInUso Then
+        For I = 0 To UBound(SharedVars.LanguageNames)
+            If I = SharedVars.extern_Selected_Language Then
 
             ElseIf GROUP_DATAGRID.Columns.Contains(testo & Trim(Str(I))) Then
                 c = GROUP_DATAGRID.Columns(testo & Trim(Str(I)))
 
-                c.HeaderText = testo2 & " (" & ComboLingua(I) & ")"
-                c.Visible = Not (AbilitaEsperto)
+                c.HeaderText = testo2 & " (" & SharedVars.LanguageNames(I) & ")"
+                c.Visible = Not (ModalitaAvanzata)
                 conta = conta + 1
                 c.DisplayIndex = conta
                 Call AdattaDimensioni(GROUP_DATAGRID.Columns(testo & Trim(Str(I))), c)
@@ -575,7 +575,7 @@ Public Class GroupsControl
 
     Private Sub RICERCATO_Group_KeyDown(sender As Object, e As KeyEventArgs) Handles RICERCATO_Group.KeyDown
         If e.KeyCode = Keys.Enter Then
-            Call CallFindNext(RICERCATO_Group.Text, GroupsNavigator)
+            Call GeneralControlFind(RICERCATO_Group.Text, GroupsNavigator)
         End If
     End Sub
 
@@ -618,7 +618,7 @@ Public Class GroupsControl
             Ricordi(0).BeginEdit()
             Ricordi(0).Item("Visible") = nuovovalore
             Ricordi(0).EndEdit()
-            Call SegnalaModificaDati(True)
+            Call SetChangedflag(True)
         End If
         Call AggiornaVisualizzazioneDati()
         Call gestioneeditdadatagrid2(GROUP_DATAGRID)
@@ -632,7 +632,7 @@ Public Class GroupsControl
         Dim Nuovogruppo As String
 
         ' The current ID is offered as the default. The answer is upper-cased before the rename.
-        Nuovogruppo = CallKeyboardInput(GDS_DeviceEditor.ID, GDS_DeviceEditor.Sequenza, SottoSequenceDeviceEditor.frmDeviceEditor, DictionaryCommonLabels.MSG_GROUPS02, lista, GROUP_ID.Text, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_.", exist, False).ToUpper
+        Nuovogruppo = Filtered_Gestione_InputBox(SharedVars, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, DictionaryCommonLabels.MSG_GROUPS02, lista, GROUP_ID.Text, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_.", exist, False).ToUpper
         If exist Then Exit Sub
         If Nuovogruppo = "" Then Exit Sub
 
@@ -673,7 +673,7 @@ Public Class GroupsControl
                     ' deletion, and detaches the deleted row. The change is flagged through
                     ' SegnalaModificaDati and NeedToBeSavedDBSet instead.
                     DeviceDataSet.AcceptChanges()   ' Chiude l'operazione di patch da Default a VO
-                    Call SegnalaModificaDati(True)
+                    Call SetChangedflag(True)
                     NeedToBeSavedDBSet = True
                     LOGGING_STRING += vbCrLf + "Groups Delete " + GroupID
                     ph = True
@@ -702,7 +702,7 @@ Public Class GroupsControl
             c.AutoSizeMode = DataGridViewAutoSizeColumnMode.AllCells
         Next
         ' The refresh goes to the first instance's grid, which need not be this one.
-        GetFirstInstance().GROUP_DATAGRID.Refresh()
+        GetGroupsControl().GROUP_DATAGRID.Refresh()
         Aggiorna_ListaOggettiCollegatiAQuestoGruppo()
         Aggiorna_ListaOggettiCollegatiANessunGruppo()
         Aggiorna_Note()
@@ -724,20 +724,20 @@ Public Class GroupsControl
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageChannels")
                         ' The first row whose TabAdr equals the offset becomes current. With no
                         ' match, the tab is still switched and the position is kept.
-                        For riga As Integer = 0 To GetFirstChannelsInstance.ChannelsNavigator.BindingSource.Count - 1
-                            Dim ricordo As DataRow = CType(GetFirstChannelsInstance.ChannelsNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
+                        For riga As Integer = 0 To GetChannelsControl().ChannelsNavigator.BindingSource.Count - 1
+                            Dim ricordo As DataRow = CType(GetChannelsControl().ChannelsNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
                             If CInt(ricordo("TabAdr")) = offset Then
-                                GetFirstChannelsInstance.ChannelsNavigator.BindingSource.Position = riga
+                                GetChannelsControl().ChannelsNavigator.BindingSource.Position = riga
                                 Exit For
                             End If
                         Next
                     Case "CalibrationValues"
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationValues")
-                        For riga As Integer = 0 To GetFirstValuesInstance.Values_Navigator.BindingSource.Count - 1
-                            Dim ricordo As DataRow = CType(GetFirstValuesInstance.Values_Navigator.BindingSource.List(riga), System.Data.DataRowView).Row
+                        For riga As Integer = 0 To GetCalibrationValuesControl().Values_Navigator.BindingSource.Count - 1
+                            Dim ricordo As DataRow = CType(GetCalibrationValuesControl().Values_Navigator.BindingSource.List(riga), System.Data.DataRowView).Row
                             If CInt(ricordo("OffsetByte")) = offset Then
-                                GetFirstValuesInstance.Values_Navigator.BindingSource.Position = riga
+                                GetCalibrationValuesControl().Values_Navigator.BindingSource.Position = riga
                                 Exit For
                             End If
                         Next
@@ -745,30 +745,30 @@ Public Class GroupsControl
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCurves")
 
-                        For riga As Integer = 0 To GetFirstCurvesInstance.MyNavigator.BindingSource.Count - 1
-                            Dim ricordo As DataRow = CType(GetFirstCurvesInstance.MyNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
+                        For riga As Integer = 0 To GetCalibrationCurvesControl().MyNavigator.BindingSource.Count - 1
+                            Dim ricordo As DataRow = CType(GetCalibrationCurvesControl().MyNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
                             If CInt(ricordo("OffsetByte")) = offset Then
-                                GetFirstCurvesInstance.MyNavigator.BindingSource.Position = riga
+                                GetCalibrationCurvesControl().MyNavigator.BindingSource.Position = riga
                                 Exit For
                             End If
                         Next
                     Case "CalibrationMaps"
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationMaps")
-                        For riga As Integer = 0 To GetFirstMapsInstance.MyNavigator.BindingSource.Count - 1
-                            Dim ricordo As DataRow = CType(GetFirstMapsInstance.MyNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
+                        For riga As Integer = 0 To GetCalibrationMapsControl().MyNavigator.BindingSource.Count - 1
+                            Dim ricordo As DataRow = CType(GetCalibrationMapsControl().MyNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
                             If CInt(ricordo("OffsetByte")) = offset Then
-                                GetFirstMapsInstance.MyNavigator.BindingSource.Position = riga
+                                GetCalibrationMapsControl().MyNavigator.BindingSource.Position = riga
                                 Exit For
                             End If
                         Next
                     Case "CalibrationCuboids"
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCuboids")
-                        For riga As Integer = 0 To GetFirstCuboidsInstance.MyNavigator.BindingSource.Count - 1
-                            Dim ricordo As DataRow = CType(GetFirstCuboidsInstance.MyNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
+                        For riga As Integer = 0 To GetCalibrationCuboidsControl().MyNavigator.BindingSource.Count - 1
+                            Dim ricordo As DataRow = CType(GetCalibrationCuboidsControl().MyNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
                             If CInt(ricordo("OffsetByte")) = offset Then
-                                GetFirstCuboidsInstance.MyNavigator.BindingSource.Position = riga
+                                GetCalibrationCuboidsControl().MyNavigator.BindingSource.Position = riga
                                 Exit For
                             End If
                         Next
@@ -779,10 +779,10 @@ Public Class GroupsControl
                         ' tab is selected.
                         If frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes") IsNot Nothing Then
                             frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes")
-                            For riga As Integer = 0 To GetFirstSharedAxesInstance.MyNavigator.BindingSource.Count - 1
-                                Dim ricordo As DataRow = CType(GetFirstSharedAxesInstance.MyNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
+                            For riga As Integer = 0 To GetCalibrationSharedAxesControl().MyNavigator.BindingSource.Count - 1
+                                Dim ricordo As DataRow = CType(GetCalibrationSharedAxesControl().MyNavigator.BindingSource.List(riga), System.Data.DataRowView).Row
                                 If CInt(ricordo("OffsetByte")) = offset Then
-                                    GetFirstSharedAxesInstance.MyNavigator.BindingSource.Position = riga
+                                    GetCalibrationSharedAxesControl().MyNavigator.BindingSource.Position = riga
                                     Exit For
                                 End If
                             Next
@@ -816,7 +816,7 @@ Public Class GroupsControl
 
     Private Sub GroupRelatedObjectsList_MouseDown(sender As Object, e As MouseEventArgs) Handles GroupRelatedObjectsList.MouseDown
         If e.Button = MouseButtons.Right Then
-            If DeviceEditorReadyToWork = True Then
+            If StartupModule.ApplicationReady = True Then
                 If GroupsNavigator IsNot Nothing Then
                     If GroupsNavigator.BindingSource IsNot Nothing Then
                         If GroupRelatedObjectsList.SelectedCells.Count > 0 Then
@@ -1095,7 +1095,7 @@ Tabella_ricerca_ricordo4:
         ricordo("GroupID") = stringfinale.ToUpper
 
         ricordo.EndEdit()
-        Call SegnalaModificaDati(True)
+        Call SetChangedflag(True)
     End Sub
 
     ''' <summary>
@@ -1130,7 +1130,7 @@ Tabella_ricerca_ricordo4:
             stringFinale = Join(laStringa, ";")
             ricordo("GroupID") = stringFinale.ToUpper
             ricordo.EndEdit()
-            Call SegnalaModificaDati(True)
+            Call SetChangedflag(True)
 
         End If
 
@@ -1146,7 +1146,7 @@ Tabella_ricerca_ricordo4:
         Dim risposta As MsgBoxResult = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, DictionaryMessageEditor.MSG1, Msgboxstring)
         If risposta = MsgBoxResult.No Then Exit Sub
         ' The first instance is disabled during the rewrite and re-enabled at the end.
-        GetFirstInstance.Enabled = False
+        GetGroupsControl().Enabled = False
         ' The sorted copy is written back into the original, so the table's physical row order
         ' changes, not only the view.
         Dim nuovatabella As DataTable = DeviceDataSet.Tables("Groups").Copy
@@ -1156,7 +1156,7 @@ Tabella_ricerca_ricordo4:
         DeviceDataSet.Tables("Groups").Clear()
         CopyTables(nuovatabella, DeviceDataSet.Tables("Groups"), "")
         DeviceDataSet.Tables("Groups").DefaultView.Sort = nomecolonna
-        Call SegnalaModificaDati(True)
+        Call SetChangedflag(True)
         ' AcceptChanges clears the Added state the refill leaves on every row.
         ' SegnalaModificaDati, just above, is what marks the data as changed.
         DeviceDataSet.Tables("Groups").AcceptChanges()
@@ -1168,17 +1168,17 @@ Tabella_ricerca_ricordo4:
         For Each c In GROUP_DATAGRID.Columns
             c.AutoSizeMode = DataGridViewAutoSizeColumnMode.AllCells
         Next
-        GetFirstInstance.GROUP_DATAGRID.Refresh()
+        GetGroupsControl().GROUP_DATAGRID.Refresh()
         Aggiorna_ListaOggettiCollegatiAQuestoGruppo()
         Aggiorna_ListaOggettiCollegatiANessunGruppo()
         Aggiorna_Note()
         Call CaricaImpostazioniDataGrid()
-        GetFirstInstance.Enabled = True
+        GetGroupsControl().Enabled = True
     End Sub
 
     Private Sub GroupFreeObjectsList_MouseDown(sender As Object, e As MouseEventArgs) Handles GroupFreeObjectsList.MouseDown
         If e.Button = MouseButtons.Right Then
-            If DeviceEditorReadyToWork = True Then
+            If StartupModule.ApplicationReady = True Then
                 If GroupsNavigator IsNot Nothing Then
                     If GroupsNavigator.BindingSource IsNot Nothing Then
                         If GroupFreeObjectsList.SelectedCells.Count > 0 Then
@@ -1206,12 +1206,12 @@ Tabella_ricerca_ricordo4:
     End Sub
 
     Private Sub NotesControl_LostFocus(sender As Object, e As EventArgs) Handles NotesControl.LostFocus
-        If DeviceEditorReadyToWork = True Then
+        If StartupModule.ApplicationReady = True Then
             If IsExecuted = False Then
 
                 If CType(sender, TextBox).Enabled = True Then
                     Dim Ricordo As DataRow = CType(GroupsNavigator.BindingSource.Current, System.Data.DataRowView).Row
-                    Call Addvalue(Ricordo, CType(sender, TextBox), False, "", False, False)
+                    Call frmS.ValidaCampoScalatura(Ricordo, CType(sender, TextBox), False, "", False, False)
 
                 End If
             End If
@@ -1219,14 +1219,14 @@ Tabella_ricerca_ricordo4:
     End Sub
 
     Private Sub Notestxt_TextChanged(sender As Object, e As EventArgs) Handles NotesControl.TextChanged
-        If DeviceEditorReadyToWork = True Then
+        If StartupModule.ApplicationReady = True Then
             If IsExecuted = False Then
 
                 If CType(sender, TextBox).Enabled = True Then
                     Dim Ricordo As DataRow = CType(GroupsNavigator.BindingSource.Current, System.Data.DataRowView).Row
                     ' TextChanged passes True as the fifth argument to Addvalue. LostFocus and
                     ' Enter pass False.
-                    Call Addvalue(Ricordo, CType(sender, TextBox), False, "", True, False)
+                    Call frmS.ValidaCampoScalatura(Ricordo, CType(sender, TextBox), False, "", True, False)
 
                 End If
             End If
@@ -1234,12 +1234,12 @@ Tabella_ricerca_ricordo4:
     End Sub
 
     Private Sub NotesControl_KeyDown(sender As Object, e As KeyEventArgs) Handles NotesControl.KeyDown
-        If DeviceEditorReadyToWork = True Then
+        If StartupModule.ApplicationReady = True Then
 
             If CType(sender, TextBox).Enabled = True Then
                 If e.KeyCode = Keys.Enter Then
                     Dim Ricordo As DataRow = CType(GroupsNavigator.BindingSource.Current, System.Data.DataRowView).Row
-                    Call Addvalue(Ricordo, CType(sender, TextBox), False, "", False, False)
+                    Call frmS.ValidaCampoScalatura(Ricordo, CType(sender, TextBox), False, "", False, False)
 
                 End If
             End If

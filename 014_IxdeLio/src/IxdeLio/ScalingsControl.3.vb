@@ -57,35 +57,35 @@ Partial Public Class ScalingsControl
                     Case "CalibrationCurves"
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCurves")
-                        For I As Integer = 0 To CommonModule.GetCalibrationCurvesControl().MyNavigator.BindingSource.Count - 1
-                            Dim RowLetta As DataRow = DirectCast(CommonModule.GetCalibrationCurvesControl().MyNavigator.BindingSource.List(I), DataRowView).Row
+                        For I As Integer = 0 To GetCalibrationCurvesControl().MyNavigator.BindingSource.Count - 1
+                            Dim RowLetta As DataRow = DirectCast(GetCalibrationCurvesControl().MyNavigator.BindingSource.List(I), DataRowView).Row
                             If CInt(RowLetta("OffsetByte")) = OffsetOggetto Then
-                                CommonModule.GetCalibrationCurvesControl().MyNavigator.BindingSource.Position = I
+                                GetCalibrationCurvesControl().MyNavigator.BindingSource.Position = I
                                 ' The array tab is chosen from the dimension index of the related
                                 ' row, and only once the matching object has been found.
-                                CommonModule.GetCalibrationCurvesControl().ArrayTabControl.SelectedTab = CommonModule.GetCalibrationCurvesControl().ArrayTabControl.Tabs(FunLavoro.IndiceTabArray(IndiceDimensione))
+                                GetCalibrationCurvesControl().ArrayTabControl.SelectedTab = GetCalibrationCurvesControl().ArrayTabControl.Tabs(DimensionIndexToTabIndex(IndiceDimensione))
                                 Exit For
                             End If
                         Next
                     Case "CalibrationMaps"
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationMaps")
-                        For I As Integer = 0 To CommonModule.GetCalibrationMapsControl().MyNavigator.BindingSource.Count - 1
-                            Dim RowLetta As DataRow = DirectCast(CommonModule.GetCalibrationMapsControl().MyNavigator.BindingSource.List(I), DataRowView).Row
+                        For I As Integer = 0 To GetCalibrationMapsControl().MyNavigator.BindingSource.Count - 1
+                            Dim RowLetta As DataRow = DirectCast(GetCalibrationMapsControl().MyNavigator.BindingSource.List(I), DataRowView).Row
                             If CInt(RowLetta("OffsetByte")) = OffsetOggetto Then
-                                CommonModule.GetCalibrationMapsControl().MyNavigator.BindingSource.Position = I
-                                CommonModule.GetCalibrationMapsControl().ArrayTabControl.SelectedTab = CommonModule.GetCalibrationMapsControl().ArrayTabControl.Tabs(FunLavoro.IndiceTabArray(IndiceDimensione))
+                                GetCalibrationMapsControl().MyNavigator.BindingSource.Position = I
+                                GetCalibrationMapsControl().ArrayTabControl.SelectedTab = GetCalibrationMapsControl().ArrayTabControl.Tabs(DimensionIndexToTabIndex(IndiceDimensione))
                                 Exit For
                             End If
                         Next
                     Case "CalibrationCuboids"
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCuboids")
-                        For I As Integer = 0 To CommonModule.GetCalibrationCuboidsControl().MyNavigator.BindingSource.Count - 1
-                            Dim RowLetta As DataRow = DirectCast(CommonModule.GetCalibrationCuboidsControl().MyNavigator.BindingSource.List(I), DataRowView).Row
+                        For I As Integer = 0 To GetCalibrationCuboidsControl().MyNavigator.BindingSource.Count - 1
+                            Dim RowLetta As DataRow = DirectCast(GetCalibrationCuboidsControl().MyNavigator.BindingSource.List(I), DataRowView).Row
                             If CInt(RowLetta("OffsetByte")) = OffsetOggetto Then
-                                CommonModule.GetCalibrationCuboidsControl().MyNavigator.BindingSource.Position = I
-                                CommonModule.GetCalibrationCuboidsControl().ArrayTabControl.SelectedTab = CommonModule.GetCalibrationCuboidsControl().ArrayTabControl.Tabs(FunLavoro.IndiceTabArray(IndiceDimensione))
+                                GetCalibrationCuboidsControl().MyNavigator.BindingSource.Position = I
+                                GetCalibrationCuboidsControl().ArrayTabControl.SelectedTab = GetCalibrationCuboidsControl().ArrayTabControl.Tabs(DimensionIndexToTabIndex(IndiceDimensione))
                                 Exit For
                             End If
                         Next
@@ -95,11 +95,11 @@ Partial Public Class ScalingsControl
                         ' when it is absent.
                         If frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes") IsNot Nothing Then
                             frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes")
-                            For I As Integer = 0 To CommonModule.GetCalibrationSharedAxesControl().MyNavigator.BindingSource.Count - 1
-                                Dim RowLetta As DataRow = DirectCast(CommonModule.GetCalibrationSharedAxesControl().MyNavigator.BindingSource.List(I), DataRowView).Row
+                            For I As Integer = 0 To GetCalibrationSharedAxesControl().MyNavigator.BindingSource.Count - 1
+                                Dim RowLetta As DataRow = DirectCast(GetCalibrationSharedAxesControl().MyNavigator.BindingSource.List(I), DataRowView).Row
                                 If CInt(RowLetta("OffsetByte")) = OffsetOggetto Then
-                                    CommonModule.GetCalibrationSharedAxesControl().MyNavigator.BindingSource.Position = I
-                                    CommonModule.GetCalibrationSharedAxesControl().ArrayTabControl.SelectedTab = CommonModule.GetCalibrationSharedAxesControl().ArrayTabControl.Tabs(FunLavoro.IndiceTabArray(IndiceDimensione))
+                                    GetCalibrationSharedAxesControl().MyNavigator.BindingSource.Position = I
+                                    GetCalibrationSharedAxesControl().ArrayTabControl.SelectedTab = GetCalibrationSharedAxesControl().ArrayTabControl.Tabs(DimensionIndexToTabIndex(IndiceDimensione))
                                     Exit For
                                 End If
                             Next
@@ -130,8 +130,7 @@ sender As Object, e As KeyEventArgs
         ' data and the related-object list are reloaded afterwards, so the panel shows the state
         ' after removal.
         FunLavoro.ChiudiDataset(DeviceDataSet)
-        FunLavoro.Inizializza(True)
-        FunLavoro.AggiornaWhereMacchine()
+        AggiornaEditor()
         RemoveUnusedScalings()
         CaricaDatiScala()
         AggiornaListaScalingCollegati()
@@ -210,7 +209,7 @@ sender As Object, e As KeyEventArgs
                 If CStr(rowsLIMITS(IL)("CalibrationTypeID")) = CommonModule.CurrentCalibrationTypeID Then
                     ' Str puts a leading space before a non-negative number, so Trim is needed to
                     ' build column names such as "DescL3" from the language index.
-                    GetScalingsControl().LimitTypeList.Items.Add(Trim(CStr(rowsLIMITS(IL)("Type"))) & " -> " & CStr(rowsLIMITS(IL)("DescL" & Trim(Str(Variabili.IndexLingua)))))
+                    GetScalingsControl().LimitTypeList.Items.Add(Trim(CStr(rowsLIMITS(IL)("Type"))) & " -> " & CStr(rowsLIMITS(IL)("DescL" & Trim(Str(SharedVars.extern_Selected_Language)))))
                 End If
             Next
         End If
@@ -269,28 +268,27 @@ sender As Object, e As KeyEventArgs
         R1("O1") = rigaTipo("O1")
         R1("G2") = rigaTipo("G2")
         R1("O2") = rigaTipo("O2")
-        FunLavoro.EditScaling.RigaScala = R1
-        FunLavoro.EditScaling.Modalita = 0
+        frmS.DatiScalatura.RigaSelezionata = R1
+        frmS.DatiScalatura.Modalita = 0
         X.Inizializza()
         ' SelApp is forced to True only while the modal dialog is open, and its previous value is
         ' restored after ShowDialog returns.
-        Dim tempVar As Boolean = CalibrationGraphicBase.SelApp
-        CalibrationGraphicBase.SelApp = True
-        X.ShowDialog(CommonModule.OwnerWindow)
-        CalibrationGraphicBase.SelApp = tempVar
-        If FunLavoro.EditScaling.Confermato Then
+        Dim tempVar As Boolean = SharedVars.extern_DialogIsActive
+        SharedVars.extern_DialogIsActive = True
+        X.ShowDialog(frmDeviceEditor)
+        SharedVars.extern_DialogIsActive = tempVar
+        If frmS.DatiScalatura.ConfermaModifiche Then
             ' Only G1, O1, G2 and O2 are written back on confirm; ID and Type of the stored row
             ' keep their values whatever the dialog did to the copy.
-            DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("G1") = FunLavoro.EditScaling.RigaScala("G1")
-            DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("O1") = FunLavoro.EditScaling.RigaScala("O1")
-            DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("G2") = FunLavoro.EditScaling.RigaScala("G2")
-            DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("O2") = FunLavoro.EditScaling.RigaScala("O2")
+            DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("G1") = frmS.DatiScalatura.RigaSelezionata("G1")
+            DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("O1") = frmS.DatiScalatura.RigaSelezionata("O1")
+            DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("G2") = frmS.DatiScalatura.RigaSelezionata("G2")
+            DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.Current, DataRowView).Row("O2") = frmS.DatiScalatura.RigaSelezionata("O2")
             ' After a confirmed edit the panel is reloaded, the file is marked modified and the
             ' working data is reinitialised, in that order.
             CaricaDatiScala()
-            FunLavoro.SegnaModificato(CommonModuleDEV.FileCorrente)
-            FunLavoro.Inizializza(True)
-            FunLavoro.AggiornaWhereMacchine()
+            SetChangedflag(True)
+            AggiornaEditor()
 
         End If
 

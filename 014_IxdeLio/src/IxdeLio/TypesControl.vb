@@ -15,8 +15,8 @@ Public Class TypesControl
     Public Sub New()
         InitializeComponent()
 
-        InizializzaControllo(Me)
-        EvneZa.Carico_lingua_form(FORM_NAME_DEV_EDITOR, gLanguageTable, Me, "frmDeviceEditor", True)
+        ImpostaControllo(Me)
+        EvneZa.Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, "frmDeviceEditor", True)
         TypesNavigator.Visible = True ' non cancellare
         ' These toolbar texts are set after the form language is loaded, so these translations are
         ' the ones that stay.
@@ -55,7 +55,7 @@ Public Class TypesControl
 
         Dim Annullato As Boolean
         Dim CalibrationTypeNewId As String
-        Dim CalibrationTypeOldId As String = WorkingCalibrationTypeID
+        Dim CalibrationTypeOldId As String = CurrentCalibrationTypeID
 
         ' Verifica che nome sia sintatticamente corretto
         ' Se id già esiste, non esce finche non inserito nome diverso o cancel
@@ -63,7 +63,7 @@ Public Class TypesControl
         Do
             Do
                 Dim Items(-1) As String
-                CalibrationTypeNewId = InputBox_Personal(FORM_NAME_DEV_EDITOR, SEZIONE_DEV_EDITOR, gLanguageTable, 4, Items, CalibrationTypeOldId, "", Annullato, False)
+                CalibrationTypeNewId = Filtered_Gestione_InputBox(SharedVars, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 4, Items, CalibrationTypeOldId, "", Annullato, False)
 
                 If Annullato Then
                     Exit Sub
@@ -93,7 +93,7 @@ Public Class TypesControl
 
         ' The control stays disabled while the ID is written to all tables.
         Me.Enabled = False
-        Dim datarow As DataRow = CType(TypesControlCorrente.TypesNavigator.BindingSource.List(TypesControlCorrente.TypesNavigator.BindingSource.Position), DataRowView).Row
+        Dim datarow As DataRow = CType(GetTypesControl().TypesNavigator.BindingSource.List(GetTypesControl().TypesNavigator.BindingSource.Position), DataRowView).Row
         datarow("ID") = CalibrationTypeNewId
 
         'Aggiorna tutte altre tabelle
@@ -109,10 +109,10 @@ Public Class TypesControl
             Next
         Next
 
-        SetModified(True)
+        SetChangedflag(True)
         Tabella_WorkingIndex_Aggiorna()
-        ' WorkingCalibrationTypeID is cleared after the rename, before the header is refreshed.
-        WorkingCalibrationTypeID = ""
+        ' CurrentCalibrationTypeID is cleared after the rename, before the header is refreshed.
+        CurrentCalibrationTypeID = ""
         AggiornaHeader()
         Me.Enabled = True
 
@@ -121,10 +121,10 @@ Public Class TypesControl
     Private Sub AggiungiNuovoDescrittore_Click(sender As Object, e As EventArgs) Handles AggiungiNuovoDescrittore.Click
         ' The device list is locked while adding, then set back to its previous state rather than
         ' forced on.
-        Dim w As Boolean = My.Forms.FrmDeviceList.Enabled
-        My.Forms.FrmDeviceList.Enabled = False
+        Dim w As Boolean = frmDeviceEditor.Enabled
+        frmDeviceEditor.Enabled = False
         AddDescriptor(False)
-        My.Forms.FrmDeviceList.Enabled = w
+        frmDeviceEditor.Enabled = w
     End Sub
 
     Private Sub TYPE_CATEGORY_TextChanged(sender As Object, e As EventArgs) Handles TYPE_CATEGORY.TextChanged
@@ -141,7 +141,7 @@ Public Class TypesControl
                     ' The navigator text is 1-based and Position is 0-based, so "3" selects
                     ' position 2. Non-numeric text makes CInt throw, which is caught, and the
                     ' position is left unchanged.
-                    TypesControlCorrente.TypesNavigator.BindingSource.Position = CInt(Types_Navigator_Text.Text) - 1
+                    GetTypesControl().TypesNavigator.BindingSource.Position = CInt(Types_Navigator_Text.Text) - 1
                     AggiornaHeader()
                 End If
             Catch
@@ -171,7 +171,7 @@ Public Class TypesControl
         Dim Datarow As DataRow = CType(TypesNavigator.BindingSource.Current, DataRowView).Row
         Dim FlagForzatura As Boolean
         Dim aDummy As DateTime
-        If AggiornaSingoloCampo(Datarow,
+        If frmS.ValidaCampoScalatura(Datarow,
                                 TYPE_MAXSIZE,
                                 False, "",
                                 False, False) Then
@@ -208,7 +208,7 @@ Public Class TypesControl
 
                 ' Each keystroke writes the field with the fifth argument True. The header and
                 ' variable names are refreshed only by Return or by leaving the field.
-                AggiornaSingoloCampo(Datarow,
+                frmS.ValidaCampoScalatura(Datarow,
                                 TYPE_MAXSIZE,
                                 False, "",
                                 True, False)
@@ -241,28 +241,28 @@ Public Class TypesControl
             If Not Me.Enabled Then
                 Exit Sub
             End If
-            TypesControlCorrente.LabelMaxSize.Visible = VisibilitaVersioneAvanzata
-            TypesControlCorrente.TYPE_MAXSIZE.Visible = VisibilitaVersioneAvanzata
-            TypesControlCorrente.FactoryNameButton_Separator.Visible = TypesControlCorrente.FactoryNameButton.Visible
+            GetTypesControl().LabelMaxSize.Visible = VisibilitaVersioneAvanzata
+            GetTypesControl().TYPE_MAXSIZE.Visible = VisibilitaVersioneAvanzata
+            GetTypesControl().FactoryNameButton_Separator.Visible = GetTypesControl().FactoryNameButton.Visible
             ' The variable name gets a white background and a tooltip only when both the
             ' professional and the advanced versions are enabled.
             If VisibilitaVersioneProfessionale And VisibilitaVersioneAvanzata Then
                 BackGroundColorFor_TYPE_VARIABLE_NAME = Color.White
-                ToolTip1.SetToolTip(TYPE_VARIABLENAME, Gestione_ToolTip(FORM_NAME_DEV_EDITOR, SEZIONE_DEV_EDITOR, gLanguageTable, "XA_TOOLTIP", Nothing))
+                ToolTip1.SetToolTip(TYPE_VARIABLENAME, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "XA_TOOLTIP", Nothing))
             Else
                 BackGroundColorFor_TYPE_VARIABLE_NAME = SystemColors.Control
                 ToolTip1.SetToolTip(TYPE_VARIABLENAME, "")
             End If
             AggiornaTooltip()
             'carica prima riga dati
-            If TypesControlCorrente.TypesNavigator.BindingSource IsNot Nothing Then
-                If TypesControlCorrente.TypesNavigator.BindingSource.List.Count > 0 Then
-                    If TypesControlCorrente.TypesNavigator.BindingSource.Position >= 0 Then
+            If GetTypesControl().TypesNavigator.BindingSource IsNot Nothing Then
+                If GetTypesControl().TypesNavigator.BindingSource.List.Count > 0 Then
+                    If GetTypesControl().TypesNavigator.BindingSource.Position >= 0 Then
                         ' BlockReading is cleared before the current record is shown.
                         If BlockReading Then SetBlockReading(False)
                         ' This shows the record at the current position, which is not necessarily
                         ' the first row.
-                        Dim datarow As DataRow = CType(TypesControlCorrente.TypesNavigator.BindingSource.List(TypesControlCorrente.TypesNavigator.BindingSource.Position), DataRowView).Row
+                        Dim datarow As DataRow = CType(GetTypesControl().TypesNavigator.BindingSource.List(GetTypesControl().TypesNavigator.BindingSource.Position), DataRowView).Row
                         Aggiorna_visualizzazione_singolo_record(datarow)
                         ValidateNumericRangeControls()
                         ValidateCustomControls()
@@ -282,7 +282,7 @@ Public Class TypesControl
         Dim nomefile As String = ""
         Dim category As Integer = 1
         If DeviceDataSet.Tables("CalibrationTypes").Columns.Contains("Category") Then
-            Dim datarow As DataRow = CType(TypesControlCorrente.TypesNavigator.BindingSource.List(TypesControlCorrente.TypesNavigator.BindingSource.Position), DataRowView).Row
+            Dim datarow As DataRow = CType(GetTypesControl().TypesNavigator.BindingSource.List(GetTypesControl().TypesNavigator.BindingSource.Position), DataRowView).Row
             category = CInt(datarow.Item("Category"))
         Else
             category = 1
@@ -306,10 +306,10 @@ Public Class TypesControl
         ' If the file already exists, Yes overwrites it, Cancel aborts and any other answer asks
         ' for a name again.
         Do
-            If SalvaFile(M0File1, nomefile, TraduciTestoAlternativo("SAVE_MIXEDDES_TITLE", "STANDARD_SAVE"), "", extention, Filtro, "", False) Then
+            If SalvaFile(frmDeviceEditor, nomefile, Determina_titolo_filedialog(SharedVars, "SAVE_MIXEDDES_TITLE", "STANDARD_SAVE"), "", extention, Filtro, "", False) Then
                 If File.Exists(nomefile) Then
                     Dim messaggio() As String = {vbCrLf & nomefile}
-                    Select Case MsgBox_Personal(FORM_NAME_DEV_EDITOR, SEZIONE_DEV_EDITOR, gLanguageTable, MsgBoxStyle.YesNoCancel, 25, messaggio)
+                    Select Case Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNoCancel, 25, messaggio)
                         Case MsgBoxResult.Yes
                             Exit Do
                         Case MsgBoxResult.Cancel
@@ -337,7 +337,7 @@ Public Class TypesControl
     Public Function CambiaVariabileInizio() As Boolean
         Dim StringaVariabile As String = ""
         Dim mFrm As New FrmListaStringhePlain
-        EvneZa.Carico_lingua_form(FORM_NAME_DEV_EDITOR, gLanguageTable, mFrm, "frmListaStringhePlain", True)
+        EvneZa.Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, mFrm, "frmListaStringhePlain", True)
         mFrm.InizializzaRicerca(GetLangItem("frmListaStringhePlain", "SearchText", Nothing))
         mFrm.Text = GetLangItem("frmDeviceEditor", "LISTTITLE_SYMBOL_ID", Nothing)
 
@@ -356,17 +356,17 @@ Public Class TypesControl
 
         Dim lunghezza As Integer = CType(Val(StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFIDStringSize")), Integer)
 
-        Dim datarow As DataRow = CType(TypesControlCorrente.TypesNavigator.BindingSource.List(TypesControlCorrente.TypesNavigator.BindingSource.Position), DataRowView).Row
+        Dim datarow As DataRow = CType(GetTypesControl().TypesNavigator.BindingSource.List(GetTypesControl().TypesNavigator.BindingSource.Position), DataRowView).Row
         Dim vname As String = CType(datarow.Item("FactoryName"), String)
 
         ' The ELF is loaded here on demand, and the variable names are refreshed only when that
         ' load succeeds.
-        If Elf.ElfIsLoaded = False Then
+        If DeviceModule.ElfClassObject.ElfIsLoaded = False Then
             Dim Caricamento_OK As Boolean
             '''''''''' carica automaticamente elf
             Dim Messaggio As String = ""
 
-            Caricamento_OK = Elf.LoadElfForValidation(FlagRamFactory, Mode_String,
+            Caricamento_OK = DeviceModule.ElfClassObject.LoadElfForValidation(FlagRamFactory, Mode_String,
                        Get_signature_list_from_ObjXmlDoc(),
                        flagbranchcode(),
                        LoadElfForced(False), AssemblyVersion(DeviceDataSet),
@@ -391,13 +391,13 @@ Public Class TypesControl
         mFrm.My_List.Columns.Add(AggiungiCampo("Name", 10, Nothing))
         mFrm.My_List.Columns.Add(AggiungiCampo("Address", 10, Nothing))
         ' tabella unica
-        For index As Integer = 0 To Elf.ListaVariabiliElfOriginaleCompatta.Length - 1
+        For index As Integer = 0 To DeviceModule.ElfClassObject.ListaVariabiliElfOriginaleCompatta.Length - 1
             Dim datarow2 As DataRow = mFrm.My_List.NewRow
             ' Index keeps the position in ListaVariabiliElfOriginaleCompatta, so the selection can
             ' be mapped back after the list is sorted or searched.
             datarow2("Index") = index
-            datarow2("Name") = Elf.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.Name
-            datarow2("Address") = "0x" & FixedSizeAddressHex(CULng(Elf.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.Address), 4)
+            datarow2("Name") = DeviceModule.ElfClassObject.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.Name
+            datarow2("Address") = "0x" & FixedSizeAddressHex(CULng(DeviceModule.ElfClassObject.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.Address), 4)
             mFrm.My_List.Rows.Add(datarow2)
         Next
 
@@ -418,7 +418,7 @@ Public Class TypesControl
         ' previous value.
         Flag_TrovatoFullMatch = Ftp_TelnetClass.FullStringMatch
         Ftp_TelnetClass.FullStringMatch = True
-        mFrm.ShowDialog(M0File1)
+        mFrm.ShowDialog(frmDeviceEditor)
         Ftp_TelnetClass.FullStringMatch = Flag_TrovatoFullMatch
         If mFrm.My_Record IsNot Nothing Then
 
@@ -433,7 +433,7 @@ Public Class TypesControl
             Dim AggiornaIstanze As Boolean = True
             Dim Mode As Integer = 4
 
-            Elf.Naviga2(Elf.ListaVariabiliElfOriginaleCompatta(Indice_invariante).oggettobase.DaDll.Name, AggiornaIstanze, Mode, indirizzo, start, Elemento)
+            DeviceModule.ElfClassObject.Naviga2(DeviceModule.ElfClassObject.ListaVariabiliElfOriginaleCompatta(Indice_invariante).oggettobase.DaDll.Name, AggiornaIstanze, Mode, indirizzo, start, Elemento)
             If Elemento.NewName <> "" Then
                 ' Conversazione necessaria per gestire nomi vecchi (non interni)
 
@@ -451,7 +451,7 @@ Public Class TypesControl
                     datarow.Item("IsArray") = CType(datarow.Item("FactoryName"), String).EndsWith("]")
                     datarow.Item("UseMaxSize") = False
                     datarow.EndEdit()
-                    SetModified(True)
+                    SetChangedflag(True)
 
                     AggiornaVariabileName(Mode_String, False, False, "", False, True)
 
@@ -486,7 +486,7 @@ Public Class TypesControl
         If GestioneEventiAttiva Then
             If TYPE_NOTES.Enabled Then
                 Dim Datarow As DataRow = CType(TypesNavigator.BindingSource.Current, DataRowView).Row
-                AggiornaSingoloCampo(Datarow,
+                frmS.ValidaCampoScalatura(Datarow,
                                 TYPE_NOTES,
                                 False, "",
                                 False, False)
@@ -500,7 +500,7 @@ Public Class TypesControl
     ''' </summary>
     Public Sub AggiornaTooltip()
         If VisibilitaVersioneProfessionale Then
-            ToolTip1.SetToolTip(TextSelectorAddress, Gestione_ToolTip(FORM_NAME_DEV_EDITOR, SEZIONE_DEV_EDITOR, gLanguageTable, "VALUE", Nothing))
+            ToolTip1.SetToolTip(TextSelectorAddress, Gestione_ToolTip(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, "VALUE", Nothing))
         Else
             ToolTip1.SetToolTip(TextSelectorAddress, "")
         End If
@@ -514,7 +514,7 @@ Public Class TypesControl
         If GestioneEventiAttiva Then
             If TextSelectorAddress.Enabled Then
                 Dim datarow As DataRow = CType(TypesNavigator.BindingSource.Current, DataRowView).Row
-                If AggiornaSingoloCampo(datarow,
+                If frmS.ValidaCampoScalatura(datarow,
                                   TextSelectorAddress,
                                  False, "",
                                   False,
@@ -537,7 +537,7 @@ Public Class TypesControl
         If GestioneEventiAttiva Then
             If TextSelectorValue.Enabled Then
                 Dim datarow As DataRow = CType(TypesNavigator.BindingSource.Current, DataRowView).Row
-                If AggiornaSingoloCampoNumeric(datarow,
+                If frmS.ValidaCampoScalatura(datarow,
                         TextSelectorValue,
                         False, "",
                         False,
@@ -870,7 +870,7 @@ Public Class TypesControl
                 Dim mess As String = calibrationsize.ToString
                 ' Keeps the field's format. If the text already starts with "0x", the computed
                 ' size is written in hex after "0x".
-                If TypesControlCorrente.TYPE_MAXSIZE.Text.StartsWith("0x") Then mess = "0x" & HEX_From_Dec(CULng(calibrationsize))
+                If GetTypesControl().TYPE_MAXSIZE.Text.StartsWith("0x") Then mess = "0x" & HEX_From_Dec(CULng(calibrationsize))
                 ' Setting Text also raises TextChanged. The explicit apply then commits and
                 ' refreshes everything.
                 TYPE_MAXSIZE.Text = mess
@@ -888,7 +888,7 @@ Public Class TypesControl
     ''' check, and duplicates are not removed.
     ''' </summary>
     Private Sub UnreferencedVariablesList_Click(sender As Object, e As EventArgs) Handles UnreferencedVariablesList.Click
-        Dim datarow As DataRow = CType(TypesControlCorrente.TypesNavigator.BindingSource.Current, DataRowView).Row
+        Dim datarow As DataRow = CType(GetTypesControl().TypesNavigator.BindingSource.Current, DataRowView).Row
         Dim Offset As String = CType(datarow("Address"), String)
         Dim val1 As Long
         Dim val2 As Long
@@ -901,12 +901,12 @@ Public Class TypesControl
         nonReferenziate = New List(Of String)
         referenziate = New List(Of String)
         CaricaVariabiliReferenziate(referenziate, True)
-        For index As Integer = 0 To UBound(Elf.ListaVariabiliElfOriginaleCompatta)
+        For index As Integer = 0 To UBound(DeviceModule.ElfClassObject.ListaVariabiliElfOriginaleCompatta)
             ' Variables flagged static are never checked or listed.
-            If Not Int01ToBool(CInt(Elf.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.flagStatic)) Then
-                Dim inizioVariabile As UInteger = Elf.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.Address
+            If Not Int01ToBool(CInt(DeviceModule.ElfClassObject.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.flagStatic)) Then
+                Dim inizioVariabile As UInteger = DeviceModule.ElfClassObject.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.Address
                 Dim fineVariabile As UInteger = 0
-                Dim ultimoByte As Long = CLng(inizioVariabile + Elf.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.byteSize) - 1
+                Dim ultimoByte As Long = CLng(inizioVariabile + DeviceModule.ElfClassObject.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.byteSize) - 1
                 ' A zero byteSize gives a last byte one below the start, so the end is pinned to
                 ' the start and the variable is treated as one byte wide.
                 If ultimoByte < inizioVariabile Then
@@ -918,12 +918,12 @@ Public Class TypesControl
                 ' its last byte lies inside the range. A variable that starts before the range and
                 ' ends after it is not listed.
                 If inizioVariabile >= val1 And inizioVariabile <= val2 Or fineVariabile >= val1 And fineVariabile <= val2 Then
-                    Dim nome As String = NomeBaseVariabile(Elf.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.Name)
+                    Dim nome As String = NomeBaseVariabile(DeviceModule.ElfClassObject.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.Name)
                     If Not referenziate.Contains(nome) Then nonReferenziate.Add(nome)
                 End If
             End If
         Next
-        MostraElenco(Join(nonReferenziate.ToArray, vbCrLf))
+        MostraMessageBoxConPossibiltaDiCopiareTestoErrore(Join(nonReferenziate.ToArray, vbCrLf))
 
     End Sub
 End Class

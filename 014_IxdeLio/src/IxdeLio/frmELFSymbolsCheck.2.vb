@@ -80,51 +80,51 @@ Partial Public Class FrmELFSymbolsCheck
         Dim Dc_ListaBruta As DataColumn
         Using TAB_ListaBruta As New DataTable("ListaBruta")
             With TAB_ListaBruta
-                Dc_ListaBruta = AggiungiCampo("Used", ENUM_TYPECODE.String_, Nothing)
+                Dc_ListaBruta = AggiungiCampo("Used", TyDataColumn.StringType, Nothing)
                 Dc_ListaBruta.Caption = GetLangItem("frmELFSymbolsCheck", "TXT112", Nothing)
                 .Columns.Add(Dc_ListaBruta)
 
-                Dc_ListaBruta = AggiungiCampo("FactoryName", ENUM_TYPECODE.String_, Nothing)
+                Dc_ListaBruta = AggiungiCampo("FactoryName", TyDataColumn.StringType, Nothing)
                 Dc_ListaBruta.Caption = GetLangItem("frmELFSymbolsCheck", "TXT100", Nothing)
                 .Columns.Add(Dc_ListaBruta)
 
-                Dc_ListaBruta = AggiungiCampo("Address", ENUM_TYPECODE.String_, Nothing)
+                Dc_ListaBruta = AggiungiCampo("Address", TyDataColumn.StringType, Nothing)
                 Dc_ListaBruta.Caption = GetLangItem("frmELFSymbolsCheck", "TXT101", Nothing)
                 .Columns.Add(Dc_ListaBruta)
 
-                Dc_ListaBruta = AggiungiCampo("NByte", ENUM_TYPECODE.Byte_, Nothing)
+                Dc_ListaBruta = AggiungiCampo("NByte", TyDataColumn.ByteType, Nothing)
                 Dc_ListaBruta.Caption = GetLangItem("frmELFSymbolsCheck", "TXT102", Nothing)
                 .Columns.Add(Dc_ListaBruta)
 
-                Dc_ListaBruta = AggiungiCampo("ELFVarType", ENUM_TYPECODE.String_, Nothing)
+                Dc_ListaBruta = AggiungiCampo("ELFVarType", TyDataColumn.StringType, Nothing)
                 Dc_ListaBruta.Caption = GetLangItem("frmELFSymbolsCheck", "TXT103", Nothing)
                 .Columns.Add(Dc_ListaBruta)
 
                 If Chiave <> "" Then
-                    Dim VariablesElf As Integer = UBound(CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale)
+                    Dim VariablesElf As Integer = UBound(ElfClassObject.ListaVariabiliElfOriginale)
                     For cont = 0 To VariablesElf
 
                         ' Only symbols whose address lies within ElfAddressMin and ElfAddressMax,
                         ' both ends included, are considered.
-                        If CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.Address >= ElfTools.ElfModule.ElfAddressMin And CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.Address <= ElfTools.ElfModule.ElfAddressMax Then
+                        If ElfClassObject.ListaVariabiliElfOriginale(cont).DaDll.Address >= SelectedTableStartAddress And ElfClassObject.ListaVariabiliElfOriginale(cont).DaDll.Address <= SelectedTableEndAddress Then
 
-                            If CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.Name Like TESTO Then
+                            If ElfClassObject.ListaVariabiliElfOriginale(cont).DaDll.Name Like TESTO Then
 
                                 ' An exact match clears every row gathered so far, and the loop
                                 ' ends once it is added, so the table then holds that symbol
                                 ' alone.
-                                If CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.Name = Chiave Then 'exact match has a priority for adding data in list, so everything is deleted
+                                If ElfClassObject.ListaVariabiliElfOriginale(cont).DaDll.Name = Chiave Then 'exact match has a priority for adding data in list, so everything is deleted
                                     .Rows.Clear()
                                 End If
 
                                 Dim Dr_List As DataRow = .NewRow
-                                Dr_List.Item("FactoryName") = CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.Name
-                                Dr_List.Item("Address") = "0x" & FixedSizeAddressHex(CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.Address, 4)
-                                Dr_List.Item("NByte") = CStr(CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.byteSize)
-                                Dr_List.Item("ELFVarType") = CStr(CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.flagELFVarType).Trim
+                                Dr_List.Item("FactoryName") = ElfClassObject.ListaVariabiliElfOriginale(cont).DaDll.Name
+                                Dr_List.Item("Address") = "0x" & FixedSizeAddressHex(ElfClassObject.ListaVariabiliElfOriginale(cont).DaDll.Address, 4)
+                                Dr_List.Item("NByte") = CStr(ElfClassObject.ListaVariabiliElfOriginale(cont).DaDll.byteSize)
+                                Dr_List.Item("ELFVarType") = CStr(ElfClassObject.ListaVariabiliElfOriginale(cont).DaDll.flagELFVarType).Trim
                                 .Rows.Add(Dr_List)
 
-                                If CoreTools.CoreModule.CoreData.ListaVariabiliElfOriginale(cont).DaDll.Name = Chiave Then
+                                If ElfClassObject.ListaVariabiliElfOriginale(cont).DaDll.Name = Chiave Then
                                     Exit For
                                 End If
 
@@ -159,11 +159,11 @@ Partial Public Class FrmELFSymbolsCheck
             Dim FiltroListaBruta As String = ""
             ' The variables table's current view filter is appended, so a symbol counts as used
             ' only if it matches a row under that filter.
-            If ElfTools.ElfModule.TabellaVariabili.DefaultView.RowFilter <> "" Then FiltroListaBruta = " AND " & ElfTools.ElfModule.TabellaVariabili.DefaultView.RowFilter
+            If CurrentTable.DefaultView.RowFilter <> "" Then FiltroListaBruta = " AND " & CurrentTable.DefaultView.RowFilter
 
             ' Doubling single quotes keeps a name from ending the string early in the Select
             ' expression, so a'b is searched as 'a''b'.
-            Dim FindGpRow() As DataRow = ElfTools.ElfModule.TabellaVariabili.Select("FactoryName = '" & CStr(DS_ListaBruta.Tables("ListaBruta").Rows(M)("FactoryName")).Replace("'", "''") & "'" & FiltroListaBruta)
+            Dim FindGpRow() As DataRow = CurrentTable.Select("FactoryName = '" & CStr(DS_ListaBruta.Tables("ListaBruta").Rows(M)("FactoryName")).Replace("'", "''") & "'" & FiltroListaBruta)
             If FindGpRow.Length > 0 Then
                 DS_ListaBruta.Tables("ListaBruta").Rows(M)("Used") = "X"
                 LastUSEDData = M

@@ -21,10 +21,10 @@ Partial Public Class FrmELFSymbolsCheck
     ' Exit immediato: non effettua il commit ma esegue due semplici verifiche per vedere se ci sono modifiche in corso e se ci sono 
     ' chiede se salvare
     ' Parte eseguito alla chiusura della form con la X
-    Private Sub frmELFSymbolsCheck_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs)
+    Private Sub frmELFSymbolsCheck_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         Dim ToCheck As DataTable
         CurrentTableGrid.Enabled = False
-        ToCheck = DbWorkingData.i1QITa0qpm6hgLV7AUhX.J3J0qafrb89.GetChanges
+        ToCheck = CurrentTable.GetChanges
         ' GetChanges returns Nothing when no row was added, changed or deleted. AcceptChanges and
         ' the following call then run only when there is something pending.
         If Not ToCheck Is Nothing Then
@@ -37,26 +37,26 @@ Partial Public Class FrmELFSymbolsCheck
                     Next
                 Next
                 ' Eventuale Commit La modifica è persistente solo in transazione ma la chiusura è senza commit
-                DbWorkingData.i1QITa0qpm6hgLV7AUhX.J3J0qafrb89.AcceptChanges()
-                CommonForms.u7m9xa00ThIPqItsxYvl.lbk0nNvQlj5(True)
+                CurrentTable.AcceptChanges()
+                SetChangedflag(True)
             End If
         End If
         ' 20110221
-        If DbWorkingData.i1QITa0qpm6hgLV7AUhX.J3J0qafrb89.TableName = "CalibrationTypes" Then
+        If CurrentTable.TableName = "CalibrationTypes" Then
             ' The filter on the shared view is cleared only for "CalibrationTypes", so later users
             ' of that table see all rows.
-            DbWorkingData.i1QITa0qpm6hgLV7AUhX.J3J0qafrb89.DefaultView.RowFilter = ""
+            CurrentTable.DefaultView.RowFilter = ""
         End If
 
         MyBase.Dispose()
     End Sub
-    Private Sub frmELFSymbolsCheck_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs)
+    Private Sub frmELFSymbolsCheck_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' 20080724
         CommonForms.u7m9xa00ThIPqItsxYvl.eVf06I3vy53("ValidationList", CurrentTableGrid)
     End Sub
 
     ' Parte eseguito alla pressione di un tasto
-    Private Sub frmELFSymbolsCheck_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub frmELFSymbolsCheck_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         Dim tasto As Short
         Dim shift As Short
 
@@ -70,7 +70,7 @@ Partial Public Class FrmELFSymbolsCheck
     End Sub
 
     ' Parte eseguito all'apertura della Form
-    Private Sub frmELFSymbolsCheck_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub frmELFSymbolsCheck_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim QualeMessaggio As Integer
         Dim OldObjectName As String
 
@@ -78,7 +78,7 @@ Partial Public Class FrmELFSymbolsCheck
         mSk01THFSy0 = True
 
         ' Setta il testo degli oggetti proprietà in base alla lingua del form
-        zD4KtQ0bCA1tnlOjAc3A.iu9aXU0bDg0yYUZ6DdSp.zIx0bHrLRHW(Me, Me.Name)
+        Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, Me.Name, True)
 
         ' This is a one-element array (index 0), not an empty one.
         ReDim HL601R6LOyM(0)
@@ -88,8 +88,8 @@ Partial Public Class FrmELFSymbolsCheck
 
         OldObjectName = Me.Name
 
-        CommonForms.u7m9xa00ThIPqItsxYvl.C9W0GxHasK9 = DbWorkingData.i1QITa0qpm6hgLV7AUhX.J3J0qafrb89.Columns.Contains("TabAdr")
-        Select Case DbWorkingData.i1QITa0qpm6hgLV7AUhX.J3J0qafrb89.TableName
+        ShowTabAdrFieldInGrid = CurrentTable.Columns.Contains("TabAdr")
+        Select Case CurrentTable.TableName
             Case "CalibrationSharedAxes", "CalibrationCurves", "CalibrationMaps", "CalibrationCuboids"
                 ' Only the shared-axis, curve, map and cuboid tables set this flag.
                 Lh801yAvZgW = True
@@ -158,7 +158,7 @@ Partial Public Class FrmELFSymbolsCheck
             KXK01XJAARA.Dock = DockStyle.Fill
 
             ' toolTip
-            GetTipProvided.SetToolTip(NewName, GetLangItem("ToolTip", "PREFIX", Nothing))
+            ToolTip1.SetToolTip(NewName, GetLangItem("ToolTip", "PREFIX", Nothing))
         Else
             ListsTabControl.TabPages.Add("Completa", GetLangItem("frmELFSymbolsCheck", "TAB1", Nothing))
 
@@ -166,13 +166,13 @@ Partial Public Class FrmELFSymbolsCheck
             KXK01XJAARA.Dock = DockStyle.Fill
 
             ' toolTip
-            GetTipProvided.SetToolTip(NewName, GetLangItem("ToolTip", "REGULAREXPRESSION", Nothing))
+            ToolTip1.SetToolTip(NewName, GetLangItem("ToolTip", "REGULAREXPRESSION", Nothing))
         End If
         ' Aggiorna l'interfaccia in base ai dati sul database
         AggiornaUIDaDatabase(False)
 
         ' RealTimeSearch decides whether typing in NewName starts a search on each change.
-        RealTimeSearch.Checked = DbWorkingData.i1QITa0qpm6hgLV7AUhX.Mcj0qumB5Be
+        RealTimeSearch.Checked = RealTimeSearchEnabled
 
         ' 20081014
         NameSearchGroupVisibility()
@@ -248,12 +248,12 @@ Partial Public Class FrmELFSymbolsCheck
 
     Public Sub CorreggiSizeArray()
         ' 20110825
-        If CommonForms.u7m9xa00ThIPqItsxYvl.dSD0GAvDkLE Then
-            If CommonForms.u7m9xa00ThIPqItsxYvl.CxM0Gp9e4yK Then
+        If globale.IsArray Then
+            If globale.UseMaxSize Then
                 ArrayPortionScrollbar.Value = ArrayPortionScrollbar.Maximum
                 ' Str puts a leading space before a positive number and Trim$ removes it. The
                 ' label shows EjX0GNVF5Ad times the scrollbar value, so 4 and 10 show "40".
-                SizeLab.Text = Trim$(Str(CommonForms.u7m9xa00ThIPqItsxYvl.EjX0GNVF5Ad * ArrayPortionScrollbar.Value))
+                SizeLab.Text = Trim$(Str(globale.ELFVarSize * ArrayPortionScrollbar.Value))
                 SistemaAspettoArrayPortionScrollBarESize()
             End If
         End If
@@ -294,7 +294,7 @@ Partial Public Class FrmELFSymbolsCheck
                 L6n01E0vtQK = Me.NewName.Text <> CType(Tipo("FactoryName"), String)
                 ' This is True for a trimmed name such as "tab[3]". CorreggiSizeArray reads this
                 ' flag.
-                CommonForms.u7m9xa00ThIPqItsxYvl.dSD0GAvDkLE = NewName.Text.Trim.EndsWith("]")
+                globale.IsArray = NewName.Text.Trim.EndsWith("]")
                 VerificavisibilityUseMaxSize()
                 VerificaVisibilityArrayPortionScrollBar()
                 VerificaAbilitazioneArrayPortionScrollBar()
@@ -312,18 +312,18 @@ Partial Public Class FrmELFSymbolsCheck
         ' the list on the selected tab holds exactly one row; otherwise nothing changes.
         If ListsTabControl.SelectedTab.Name = "Strutturata" Then
             If Me.Vvy01Ped2lH.ListaElfa.Rows.Count = 1 Then
-                CommonForms.u7m9xa00ThIPqItsxYvl.iYk0GVXBv6X = CByte(Vvy01Ped2lH.ListaElfa.Rows(0).Cells("ELFVarType").Value)
-                CommonForms.u7m9xa00ThIPqItsxYvl.wie0GSryhHg = CStr(Vvy01Ped2lH.ListaElfa.Rows(0).Cells("Address").Value)
+                globale.ELFVarSignChar = CByte(Vvy01Ped2lH.ListaElfa.Rows(0).Cells("ELFVarType").Value)
+                globale.ELFVarAddress = CStr(Vvy01Ped2lH.ListaElfa.Rows(0).Cells("Address").Value)
             Else
                 Exit Sub
             End If
         Else
             If Me.KXK01XJAARA.ListaElfa.Rows.Count = 1 Then
-                CommonForms.u7m9xa00ThIPqItsxYvl.iYk0GVXBv6X = CByte(KXK01XJAARA.ListaElfa.Rows(0).Cells("ELFVarType").Value)
-                CommonForms.u7m9xa00ThIPqItsxYvl.wie0GSryhHg = CStr(KXK01XJAARA.ListaElfa.Rows(0).Cells("Address").Value)
+                globale.ELFVarSignChar = CByte(KXK01XJAARA.ListaElfa.Rows(0).Cells("ELFVarType").Value)
+                globale.ELFVarAddress = CStr(KXK01XJAARA.ListaElfa.Rows(0).Cells("Address").Value)
                 ' Riporta l'array portion al valore minimo, da qui in avanti va resettato in NewNameTextChanged
-                CommonForms.u7m9xa00ThIPqItsxYvl.CxM0Gp9e4yK = False
-                SizeLab.Text = Trim$(Str(CommonForms.u7m9xa00ThIPqItsxYvl.EjX0GNVF5Ad))
+                globale.UseMaxSize = False
+                SizeLab.Text = Trim$(Str(globale.ELFVarSize))
             Else
                 Exit Sub
             End If
@@ -367,8 +367,8 @@ Partial Public Class FrmELFSymbolsCheck
 
         ' ReDim without Preserve gives fresh zeroed arrays with one entry per table row. An empty
         ' table gives arrays of length 0.
-        ReDim Pev01b5CtIb(0 To DbWorkingData.i1QITa0qpm6hgLV7AUhX.J3J0qafrb89.Rows.Count - 1)
-        ReDim Aug01BFeKqv(0 To DbWorkingData.i1QITa0qpm6hgLV7AUhX.J3J0qafrb89.Rows.Count - 1)
+        ReDim Pev01b5CtIb(0 To CurrentTable.Rows.Count - 1)
+        ReDim Aug01BFeKqv(0 To CurrentTable.Rows.Count - 1)
         AggiornaColoriRighe()
 
         ' The error bar and buttons are refreshed after the rows have been recoloured.

@@ -15,12 +15,12 @@ Namespace fCLw40Oveky4EmgcmsmN
         ''' <summary>Card field contents management</summary>
         Public Sub ControlloEstremi_Kernel(Optional ByVal e As Boolean = True)
             Dim m As Integer
-            Select Case Card.GetLine_Kernel(DeviceDataSet)
+            Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_Kernel(DeviceDataSet)
                 Case "CAN", "ETHERNET"
                     ' Blue text means the edited value differs from the stored card field. Both
                     ' sides are parsed first, so a difference only in hex, decimal or separator
                     ' formatting stays black.
-                    If ValTollerante_EsaDecSeparatori(GetCardField(ds5, CardField.CanIDBaseToPC_Kernel), False) = ValTollerante_EsaDecSeparatori(CanIDBaseToPC_Kernel.Text, False) Then
+                    If ValTollerante_EsaDecSeparatori(CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT4), False) = ValTollerante_EsaDecSeparatori(CanIDBaseToPC_Kernel.Text, False) Then
                         CanIDBaseToPC_Kernel.ForeColor = Color.Black
                     Else
                         CanIDBaseToPC_Kernel.ForeColor = Color.Blue
@@ -31,7 +31,7 @@ Namespace fCLw40Oveky4EmgcmsmN
                             Dim z As Integer = ValTollerante_EsaDecSeparatori(CanIDBaseToPC_Kernel.Text, False)
 
                             Dim j As Boolean = True
-                            If CardStruct(ActualCardIndex).Kernel_Extended_CAN_Id_Flag Then
+                            If DeviceSettingsList(DeviceKey).Kernel_Extended_CAN_Id_Flag Then
                                 Call EstrapolaDatiDaIdEstesoSingolo(z, m, hHYOtPalgag)
                                 ' In extended mode, the third value returned must be at most
                                 ' 262143 (2^18 - 1). Otherwise the field is marked invalid.
@@ -41,9 +41,9 @@ Namespace fCLw40Oveky4EmgcmsmN
                             End If
 
                             Dim nNumberOfBitsEcuAddress As Integer = 11
-                            If CardStruct(ActualCardIndex).Kernel_Extended_CAN_Id_Flag Then nNumberOfBitsEcuAddress = 29
+                            If DeviceSettingsList(DeviceKey).Kernel_Extended_CAN_Id_Flag Then nNumberOfBitsEcuAddress = 29
                             If j Then
-                                Select Case Card.GetLine_Kernel(ds5)
+                                Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_Kernel(DeviceDataSet)
                                     Case "CAN"
                                         ' With 29-bit IDs any extracted value is accepted here.
                                         ' Only the 11-bit case limits it to 0..65535.
@@ -77,7 +77,7 @@ Namespace fCLw40Oveky4EmgcmsmN
                         CanIDBaseToPC_Kernel.BackColor = Color.Red
                     End If
                 Case "K-LINE"
-                    If ValTollerante_EsaDecSeparatori(GetCardField(ds5, CardField.CanIDBaseToPC_Kernel), False) = ValTollerante_EsaDecSeparatori(CanIDBaseToPC_Kernel.Text, False) Then
+                    If ValTollerante_EsaDecSeparatori(CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT4), False) = ValTollerante_EsaDecSeparatori(CanIDBaseToPC_Kernel.Text, False) Then
                         CanIDBaseToPC_Kernel.ForeColor = Color.Black
                     Else
                         CanIDBaseToPC_Kernel.ForeColor = Color.Blue
@@ -138,12 +138,12 @@ Namespace fCLw40Oveky4EmgcmsmN
             ' Both flags are cleared first, so every early exit leaves them False.
             MustSetELFKernelFlag = False
             MustSetKernelFlag = False
-            If Not ELFAvailable Then Exit Sub
+            If Not ElfCaricato Then Exit Sub
             Dim d As DateTime
             Dim ELFFileInexistentOrNotReadable0 As Boolean
             Dim sFileELF_Kernel As String
             sFileELF_Kernel = GetELFName(d)
-            If CalneZa.BriraLix.ELFExists(sFileELF_Kernel, d, ELFFileInexistentOrNotReadable0, ECT_APPLICATIONPATH) Then
+            If CalneZa.BriraLix.ELFExists(sFileELF_Kernel, d, ELFFileInexistentOrNotReadable0, SharedVars.extern_CheckELFDateEnable) Then
                 ' A positive difference means the file on disk is newer than the date returned by
                 ' GetELFName.
                 If DateDiff(DateInterval.Second, d, FileDateTime(sFileELF_Kernel)) > 0 Then MustSetELFKernelFlag = True
@@ -175,7 +175,7 @@ Namespace fCLw40Oveky4EmgcmsmN
             Visible = False
             With New CompareScriptsForm(CompareAnscript.ASAP2)
                 .SetCloseCallback(AddressOf RestoreAfterCompare)
-                .ShowDialog(MAIN_MDI)
+                .ShowDialog(Me)
             End With
         End Sub
 
@@ -184,7 +184,7 @@ Namespace fCLw40Oveky4EmgcmsmN
             Visible = False
             With New CompareScriptsForm(CompareAnscript.HTML)
                 .SetCloseCallback(AddressOf RestoreAfterCompare)
-                .ShowDialog(MAIN_MDI)
+                .ShowDialog(Me)
             End With
         End Sub
 #End Region
@@ -197,7 +197,7 @@ Namespace fCLw40Oveky4EmgcmsmN
         Private Sub RestoreAfterCompare()
             Visible = True
             Enabled = True
-            ABLTables()
+            MakeSaveButtonsAvailable(False)
             Call changeDevice(GetChannelInfo().IndiceRecordCanaleCorrenteBase0, False)
             StartThread()
         End Sub
@@ -207,7 +207,7 @@ Namespace fCLw40Oveky4EmgcmsmN
             ' A deactivation while the form is disabled, such as during a script comparison, is
             ' ignored.
             If Not Enabled Then Exit Sub
-            If My.Application.OpenForms.Count = 2 Then
+            If Application.OpenForms.Count = 2 Then
                 If CTSP_Running Then
                     ' The previous value is kept so that a failing Close can restore both flags.
                     Dim q As Boolean = NOREAD_DB
@@ -228,9 +228,9 @@ Namespace fCLw40Oveky4EmgcmsmN
             Dim f As DateTime
             ' If the state has not changed, nothing happens. The ELF file is registered only when
             ' the service is switched on.
-            If AutomaticValidationServiceState = AutomaticValidationIsEnabled.Checked Then Exit Sub
-            AutomaticValidationServiceState = AutomaticValidationIsEnabled.Checked
-            If Not AutomaticValidationServiceState Then Exit Sub
+            If EnableAutomaticValidation = AutomaticValidationIsEnabled.Checked Then Exit Sub
+            EnableAutomaticValidation = AutomaticValidationIsEnabled.Checked
+            If Not EnableAutomaticValidation Then Exit Sub
             Dim sFileELF_Kernel As String = GetELFName(f)
             addAppInFileChangedDictionary(sFileELF_Kernel, False, False, "", True, True)
         End Sub
@@ -240,19 +240,19 @@ Namespace fCLw40Oveky4EmgcmsmN
 #Region "ExcludeAddRangesWhenGeneratingX"
 
         Private Sub ExcludedPrefixes_TextChanged(ByVal e As Object, ByVal m As EventArgs) Handles ExcludedPrefixes.TextChanged
-            If DBEditEnabled Then
+            If StartupModule.ApplicationReady Then
                 ' Data without this column gets it added on demand, and the database is marked as
                 ' changed.
                 If DeviceDataSet.Tables("ELFData").Columns.Contains("ExcludedPrefixes") = False Then
                     DeviceDataSet.Tables("ELFData").Columns.Add(AggiungiCampo("ExcludedPrefixes", 10, Nothing))
-                    SetHasDBChangedForEnabledApply(True)
-                    ABLTables()
+                    SetChangedflag(True)
+                    MakeSaveButtonsAvailable(False)
                 End If
                 ' The row is written only when the value differs, so unchanged text does not
                 ' trigger ABLTables.
                 If Not CStr(DeviceDataSet.Tables("ELFData").Rows(0).Item("ExcludedPrefixes")) = ExcludedPrefixes.Text Then
                     DeviceDataSet.Tables("ELFData").Rows(0).Item("ExcludedPrefixes") = ExcludedPrefixes.Text
-                    ABLTables()
+                    MakeSaveButtonsAvailable(False)
                 End If
             End If
         End Sub
@@ -267,15 +267,15 @@ Namespace fCLw40Oveky4EmgcmsmN
 
         ''' <summary>Verify the validity of the textbox information 'IncludedAddressRanges'</summary>
         Public Sub AddressRangeCheck()
-            If DBEditEnabled Then
+            If StartupModule.ApplicationReady Then
                 If DeviceDataSet.Tables("ELFData").Columns.Contains("IncludedAddressRanges") = False Then
                     DeviceDataSet.Tables("ELFData").Columns.Add(AggiungiCampo("IncludedAddressRanges", 10, Nothing))
-                    SetHasDBChangedForEnabledApply(True)
-                    ABLTables()
+                    SetChangedflag(True)
+                    MakeSaveButtonsAvailable(False)
                 End If
                 If Not CStr(DeviceDataSet.Tables("ELFData").Rows(0).Item("IncludedAddressRanges")) = IncludedAddressRanges.Text Then
                     DeviceDataSet.Tables("ELFData").Rows(0).Item("IncludedAddressRanges") = IncludedAddressRanges.Text
-                    ABLTables()
+                    MakeSaveButtonsAvailable(False)
                 End If
             End If
 
@@ -293,15 +293,15 @@ Namespace fCLw40Oveky4EmgcmsmN
         End Sub
 
         Private Sub useIncludedAddresses_CheckedChanged(ByVal e As Object, ByVal m As EventArgs) Handles useIncludedAddresses.CheckedChanged
-            If DBEditEnabled Then
+            If StartupModule.ApplicationReady Then
                 If DeviceDataSet.Tables("ELFData").Columns.Contains("UseIncludedAddressRanges") = False Then
                     DeviceDataSet.Tables("ELFData").Columns.Add(AggiungiCampo("UseIncludedAddressRanges", 1, Nothing))
-                    SetHasDBChangedForEnabledApply(True)
-                    ABLTables()
+                    SetChangedflag(True)
+                    MakeSaveButtonsAvailable(False)
                 End If
                 If Not CBool(DeviceDataSet.Tables("ELFData").Rows(0).Item("UseIncludedAddressRanges")) = useIncludedAddresses.Checked Then
                     DeviceDataSet.Tables("ELFData").Rows(0).Item("UseIncludedAddressRanges") = useIncludedAddresses.Checked
-                    ABLTables()
+                    MakeSaveButtonsAvailable(False)
                 End If
             End If
             ' The Enabled state must be set before AddressRangeCheck runs, because the check reads
@@ -317,7 +317,7 @@ Namespace fCLw40Oveky4EmgcmsmN
 #Region "DEBUG"
 
         Private Sub TestButton_Click(ByVal e As Object, ByVal m As EventArgs) Handles TestButton.Click
-            MessageBox.Show(Platform)
+            MessageBox.Show(Environment.OSVersion.Platform.ToString())
         End Sub
 
 #Region "RemoveRowButton"
@@ -329,7 +329,7 @@ Namespace fCLw40Oveky4EmgcmsmN
                     Dim y As Integer = IDGrid.SelectedRows(0).Index
 
                     DeviceDataSet.Tables("CAN_Id_List").Rows.RemoveAt(y)
-                    SetHasDBChangedForEnabledApply(True)
+                    SetChangedflag(True)
                     ' The grid is rebuilt from the table so that its indexes match the table rows
                     ' again after the removal.
                     Me.IDGrid.Rows.Clear()
@@ -350,7 +350,7 @@ Namespace fCLw40Oveky4EmgcmsmN
 
                     Next
                     RemoveID.Enabled = IDGrid.Rows.Count > 0
-                    ABLTables()
+                    MakeSaveButtonsAvailable(False)
                 End If
             End If
         End Sub
