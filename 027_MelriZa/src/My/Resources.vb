@@ -1,6 +1,5 @@
 ' The pictures and sounds of the display program (toolbar and status icons, logo, beep) are not among
-' the sources: those items are blank 16x16 pictures (the windows' icons are made from them) and no
-' sound is there to play. The LEDs of the displays are drawn: a dot
+' the sources: those items show an empty (transparent) picture and no sound is there to play. The LEDs of the displays are drawn: a dot
 ' of their colour, bright when on (_H) and dark when off (_L).
 Namespace My.Resources
     Friend Module Resources
