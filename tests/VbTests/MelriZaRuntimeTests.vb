@@ -131,6 +131,7 @@ Public Class MelriZaRuntimeTests
         Dim damaged As String = IO.Path.Combine(folder, "DAMAGED.WDB")
         IO.File.WriteAllBytes(damaged, {1, 2, 3, 4, 5, 6, 7, 8})
         MelriZaCommonModule.FormStates = {New MelriZa.DisplayFormStateClass()}
+        Dim previousMain As MelriZa.frmMDI = AppContext.AppContext.MainForm
         Using main As New MelriZa.frmMDI()
             Try
                 For Each page As String In {IO.Path.Combine(folder, "MISSING.WDB"), damaged}
@@ -138,6 +139,7 @@ Public Class MelriZaRuntimeTests
                     Assert.DoesNotContain(MelriZaCommonModule.FormStates, Function(state) state.Loaded)
                 Next
             Finally
+                AppContext.AppContext.MainForm = previousMain
                 IO.Directory.Delete(folder, True)
             End Try
         End Using
