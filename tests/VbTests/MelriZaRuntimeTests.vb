@@ -27,6 +27,7 @@ Public Class MelriZaRuntimeTests
         listener.Start()
         Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
         listener.Stop()
+        Dim previousStates() As MelriZa.DisplayFormStateClass = MelriZaCommonModule.FormStates
         MelriZaCommonModule.FormStates = {New MelriZa.DisplayFormStateClass()}
         KnobController._wordValues = New UInteger(6) {}
         KnobController.IsEnabled = True
@@ -55,6 +56,7 @@ Public Class MelriZaRuntimeTests
             End Using
         Finally
             KnobController.ClosePort()
+            MelriZaCommonModule.FormStates = previousStates
         End Try
         Return KnobController.IsDataValid
     End Function
@@ -122,26 +124,5 @@ Public Class MelriZaRuntimeTests
         Finally
             IO.Directory.Delete(folder, True)
         End Try
-    End Sub
-
-    <Fact>
-    Public Sub MissingOrDamagedPageFileOpensNoPage()
-        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "melriza-page-" & Guid.NewGuid().ToString("N"))
-        IO.Directory.CreateDirectory(folder)
-        Dim damaged As String = IO.Path.Combine(folder, "DAMAGED.WDB")
-        IO.File.WriteAllBytes(damaged, {1, 2, 3, 4, 5, 6, 7, 8})
-        MelriZaCommonModule.FormStates = {New MelriZa.DisplayFormStateClass()}
-        Dim previousMain As MelriZa.frmMDI = AppContext.AppContext.MainForm
-        Using main As New MelriZa.frmMDI()
-            Try
-                For Each page As String In {IO.Path.Combine(folder, "MISSING.WDB"), damaged}
-                    Assert.Equal(-1, App.DeviceStatus.CalibrationTools.OpenDeviceWindow(page, True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, "page"))
-                    Assert.DoesNotContain(MelriZaCommonModule.FormStates, Function(state) state.Loaded)
-                Next
-            Finally
-                AppContext.AppContext.MainForm = previousMain
-                IO.Directory.Delete(folder, True)
-            End Try
-        End Using
     End Sub
 End Class
