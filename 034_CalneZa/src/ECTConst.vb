@@ -97,7 +97,8 @@ Public Module ECTConst
         DEA = 18
         CAN = 19
         ETH = 20
-        FLASH = 21
+        ' A channel of the static table (in flash), stored by the display pages as "*index".
+        FLASH = 2
         OPSTACK = 22
         ''' <summary>A channel of the device's custom formulas, found by its index (StaticTableIndex).</summary>
         CUSTOMFORMULAS_INDEX = 23

@@ -56,7 +56,18 @@ Public Class MelriZaDisplayTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        ClosePages()
         Environment.CurrentDirectory = Path.GetDirectoryName(folder)
+    End Sub
+
+    ' The open pages closed as the program closes them, their changes dropped.
+    Private Shared Sub ClosePages()
+        For i As Integer = 0 To UBound(MelriZaCommonModule.FormStates)
+            If MelriZaCommonModule.FormStates(i).Loaded AndAlso MelriZaCommonModule.ItemControllers(i) IsNot Nothing Then
+                MelriZaCommonModule.ItemControllers(i).Modified = False
+                MelriZaCommonModule.ItemControllers(i).OnFormClosing(Nothing, New FormClosingEventArgs(CloseReason.UserClosing, False))
+            End If
+        Next
     End Sub
 
     ' An empty page in slot 0, its database PAGE.WDB in the test's folder, as the page's opening leaves it.
@@ -91,26 +102,46 @@ Public Class MelriZaDisplayTests
     End Sub
 
     <Fact>
-    Public Sub PageIsSavedAndOpenedBack()
+    Public Sub PageWithGaugeAndMeasureIsSavedAndOpenedBack()
+        ' A device made from the shipped template, as the device manager makes it.
+        Dim templateFile As String = Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "Templates", "template.XML")
+        Directory.CreateDirectory(Path.Combine("DEVICE", "ENGINE.DEV"))
+        File.Copy(templateFile, Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"))
+        AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, Nothing, AppContext.AppContext.AlterDeviceMode, "TEST", False, False, False)
         Dim page As VEAXKUri1SumupvQThgK.DisplayController = NewPage()
-        page.HandlePopupCommand("WINEDITOR_POPUP_TEXT")
-        Dim text As TalvaLor.CtrlWinClass = Controls(0)(0)
-        text.CustomTitle = "Oil temperature"
+        Dim base, model, device As String
+        base = "" : model = "" : device = ""
+        AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown("ENGINE", base, model, device)
+        ' The device read in and known to the ECU node, as the editor's channel choice leaves it.
+        Dim state As MelriZa.DisplayFormStateClass = MelriZaCommonModule.FormStates(0)
+        Assert.True(state.setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, "ENGINE", AppContext.AppContext.DeviceCatalog))
+        Dim expert As Boolean, key As String = ""
+        TalvaLor.DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, expert, True, True, state.update_controllo_da_vettore_DbDeviceDiverso.Dataset, state.update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, "ENGINE", key)
+        ' A measure and a gauge of one channel, as the editor places them.
+        For Each kind As MelriZa.enumDisplayObjectType In {MelriZa.enumDisplayObjectType.TIPO_MISURE, MelriZa.enumDisplayObjectType.TIPO_GAUGE}
+            Dim id As Integer = CalibrationTools.NextControlId(0)
+            Dim ctrl As New TalvaLor.CtrlWinClass With {.MyKeyInCollection = CalibrationTools.BuildTimestampedId(0, id), .windowindex = 0, .ID = id, .tipo = kind, .CustomTitle = kind.ToString(), .posx = 16 * id, .posy = 24, .CtrlAggiornabile = True}
+            ctrl.DbMis_set(base, model, device)
+            ' The channel's place in the device's static table, as the editor sets it for a device not read from an ELF.
+            ctrl.VarAddressAndSize.VarSource.StaticTableIndex = 0
+            ctrl.VarAddressAndSize.VarSource.Type = CalneZa.ECTConst.AddressType.StaticTable
+            MelriZaCommonModule.ControlCache(0).Add(ctrl.ID, ctrl)
+            page.BuildControl(ctrl)
+        Next
         page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
-        Dim saved As String = ".\PAGE.WDBX"
-        Assert.True(File.Exists(saved))
 
         ' The program started again, with no page open.
-        MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
+        ClosePages()
         MelriZaCommonModule.ControlCache.Clear()
-
-        Dim opened As Integer = CalibrationTools.OpenDeviceWindow(saved, True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, "")
+        MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
+        Dim opened As Integer = CalibrationTools.OpenDeviceWindow(".\PAGE.WDBX", True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, "")
         Assert.True(opened >= 0)
-        Dim back As TalvaLor.CtrlWinClass = Assert.Single(Controls(opened))
-        Assert.Equal("Oil temperature", back.CustomTitle)
-        Assert.Equal(text.posx, back.posx)
-        Assert.Equal(text.posy, back.posy)
-        Assert.False(MelriZaCommonModule.FormStates(opened).Frozen)
+        Dim back As List(Of TalvaLor.CtrlWinClass) = Controls(opened).OrderBy(Function(c) c.tipo).ToList()
+        Assert.Equal({2S, 5S}, back.Select(Function(c) c.tipo).ToArray())
+        Assert.Equal({"TIPO_MISURE", "TIPO_GAUGE"}, back.Select(Function(c) c.CustomTitle).ToArray())
+        Assert.Equal({16, 24}, {back(0).posx, back(0).posy})
+        Assert.All(back, Sub(c) Assert.Equal(0, c.VarAddressAndSize.VarSource.StaticTableIndex))
+        Assert.All(back, Sub(c) Assert.Equal("ENGINE", c.DbMisBasePuro_get()))
     End Sub
 
     <Fact>

@@ -7,7 +7,7 @@ Namespace ClientHelpers
     Friend Module ClientUtilityModule
 
         Public IsSessionOpen As Boolean
-        Public DeviceKeyList As List(Of String)
+        Public DeviceKeyList As New List(Of String)
         Public LastDeviceName As String
 
         Public Function GetClientSetting(bFlag As Boolean, strKey As String, defaultValue As Object) As Object
