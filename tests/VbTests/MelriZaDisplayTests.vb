@@ -5,6 +5,7 @@ Imports W7kHE9rWcbWLx9JQ3mTM
 
 ' 027 MelriZa, the display program: the display editor builds a page from its popup menu, and
 ' the page is saved and opened again.
+
 ' The start's globals (MelriZa.StartupModule.Start) but the device-database server, which the
 ' main menu runs: the texts, the calibration service, the ECU node and the main window; the main
 ' window is closed after the tests, so that its timers act on no other test's files.
