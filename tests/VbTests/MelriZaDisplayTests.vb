@@ -94,8 +94,13 @@ Public Class MelriZaDisplayTests
     <Fact>
     Public Sub EditorAddsTextUndoesAndRedoesIt()
         Dim page As VEAXKUri1SumupvQThgK.DisplayController = NewPage()
+        ' A right press on the page opens its popup there; the text is placed at that point, on the
+        ' editor's 8-pixel grid.
+        page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, 43, 21, 0))
         page.HandlePopupCommand("WINEDITOR_POPUP_TEXT")
-        Assert.Equal("TEXT", Assert.Single(Controls(0)).CustomTitle)
+        Dim text As TalvaLor.CtrlWinClass = Assert.Single(Controls(0))
+        Assert.Equal("TEXT", text.CustomTitle)
+        Assert.Equal({40, 24}, {text.posx, text.posy})
         page.HandlePopupCommand("WINEDITOR_POPUP_UNDO")
         Assert.Empty(Controls(0))
         page.HandlePopupCommand("WINEDITOR_POPUP_REDO")

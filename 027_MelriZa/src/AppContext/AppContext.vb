@@ -37,8 +37,8 @@ Module AppContext
     ''' <summary>The screen's scale against the pages' design (positions are stored divided by it).</summary>
     Public ScaleX As Double = 1
     Public ScaleY As Double = 1
-    ''' <summary>The display editor's grid, in pixels.</summary>
-    Public GridStep As Integer = 8
+    ''' <summary>Page units a pixel of the display editor (a position is the pixel times it; the editor snaps pixels to 8).</summary>
+    Public GridStep As Integer = 1
 
     ''' <summary>Polling of the ECU on; switched off while a write or a scan runs.</summary>
     Public PollingEnabled As Boolean = True
