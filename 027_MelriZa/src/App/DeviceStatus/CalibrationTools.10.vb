@@ -137,7 +137,7 @@ Namespace App.DeviceStatus
             Dim RKey As Microsoft.Win32.RegistryKey = Nothing
             Dim RVal As String
 
-            RKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey("\Excel.Application\CurVer", False)
+            RKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey("Excel.Application\CurVer", False)
             If RKey Is Nothing Then Return (False)
 
             RVal = CStr(RKey.GetValue("", Nothing))
