@@ -108,6 +108,22 @@ Public Class MelriZaDisplayTests
     End Sub
 
     <Fact>
+    Public Sub EditorAlignsTheSelectionOnThePickedControl()
+        Dim page As VEAXKUri1SumupvQThgK.DisplayController = NewPage()
+        For Each point As Point In {New Point(43, 21), New Point(91, 61)}
+            page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, point.X, point.Y, 0))
+            page.HandlePopupCommand("WINEDITOR_POPUP_TEXT")
+        Next
+        Dim texts As List(Of TalvaLor.CtrlWinClass) = Controls(0).OrderBy(Function(c) c.posx).ToList()
+        ' Align on X, then a press on the control to align to.
+        page.HandlePopupCommand("WINEDITOR_POPUP_SELECTALL")
+        page.HandlePopupCommand("WINEDITOR_POPUP_ALIGNX")
+        page.SelectControl(texts(1))
+        Assert.Equal({88, 88}, texts.Select(Function(c) c.posx).ToArray())
+        Assert.Equal({24, 64}, texts.Select(Function(c) c.posy).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub PageWithGaugeAndMeasureIsSavedAndOpenedBack()
         ' A device made from the shipped template, as the device manager makes it.
         Dim templateFile As String = Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "Templates", "template.XML")
