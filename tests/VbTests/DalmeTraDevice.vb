@@ -29,13 +29,15 @@ Public Module DalmeTraDevice
         Directory.CreateDirectory(Path.Combine("DEVICE", "ENGINE.DEV"))
         device.WriteXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
         CalibrationEditor.ApplicationModule.SharedData.LoadDeviceList(Nothing, Nothing, CalibrationEditor.ApplicationModule.CurrentAlterDevice, "TEST", False, False, False)
-        ' As the window's opening leaves it: type 1 (main calibration), no notes.
-        With AppState.CalibrationGlobals.Calibrations(0)
-            .Device_selezionato_fullPathDeviceName = .CalibECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(0)
-            .BasicCalibrationInfo.TabelType = 0
-            .Requested_Calibration_Type_assignment = 1
-            .Notes = ""
-        End With
+        ' As the window's opening leaves them: type 1 (main calibration), no notes.
+        For window As Integer = 0 To 1
+            With AppState.CalibrationGlobals.Calibrations(window)
+                .Device_selezionato_fullPathDeviceName = .CalibECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(0)
+                .BasicCalibrationInfo.TabelType = 0
+                .Requested_Calibration_Type_assignment = 1
+                .Notes = ""
+            End With
+        Next
     End Sub
 
     Private Sub AddRow(ByVal data As DataSet, ByVal table As String, ByVal ParamArray values As String())
@@ -49,9 +51,9 @@ Public Module DalmeTraDevice
         data.Tables(table).Rows.Add(row)
     End Sub
 
-    ''' <summary>The calibration table of window 0 after file is opened through the File open code.</summary>
-    Public Function Opened(ByVal file As String) As Byte()
-        Assert.True(CalibrationFiles.CalibrationLoader.OpenCalibrationFile(0, "", False, Path.GetFullPath(file)))
-        Return AppState.CalibrationGlobals.Calibrations(0).Tabella_array_0based.Take(AppState.CalibrationGlobals.Calibrations(0).BasicCalibrationInfo.num_bytes_tabella).ToArray()
+    ''' <summary>The calibration table of a window (0 unless given) after file is opened in it through the File open code.</summary>
+    Public Function Opened(ByVal file As String, Optional ByVal window As Integer = 0) As Byte()
+        Assert.True(CalibrationFiles.CalibrationLoader.OpenCalibrationFile(window, "", False, Path.GetFullPath(file)))
+        Return AppState.CalibrationGlobals.Calibrations(window).Tabella_array_0based.Take(AppState.CalibrationGlobals.Calibrations(window).BasicCalibrationInfo.num_bytes_tabella).ToArray()
     End Function
 End Module

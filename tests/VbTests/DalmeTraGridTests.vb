@@ -10,17 +10,21 @@ Public Class DalmeTraGridTests
     Public Sub New(ByVal start As DalmeTraStart)
     End Sub
 
-    ''' <summary>The map M1 opened from a .TAB and shown in the window's grid; its object index.</summary>
-    Private Function OpenMap() As Integer
-        DalmeTraDevice.UseCalibrationDevice()
-        File.WriteAllText("MAP.TAB", "   1   2   3   4   5   6   7   8" & vbCrLf & "   9  10  11  12  13  14  15  16" & vbCrLf)
-        DalmeTraDevice.Opened("MAP.TAB")
-        With AppState.CalibrationGlobals.Calibrations(0)
-            Dim index As Integer = Array.FindIndex(.OGGETTI_ARRAY, Function(o) o IsNot Nothing AndAlso o.FactoryName = "M1")
-            window.ElencoGruppiEOggettiTreeDEV.SelectedNode = Nodes(window.ElencoGruppiEOggettiTreeDEV.Nodes).First(Function(n) TypeOf n.DataKey Is DescriptorReader.DescriptorLookup.GridRowKey AndAlso CType(n.DataKey, DescriptorReader.DescriptorLookup.GridRowKey).ObjectIndex = index)
-            Return index
-        End With
-    End Function
+    ''' <summary>The map M1 selected in a window's tree, so that its grid shows it.</summary>
+    Private Shared Sub SelectMap(ByVal index As Integer)
+        Dim objectIndex As Integer = Array.FindIndex(AppState.CalibrationGlobals.Calibrations(index).OGGETTI_ARRAY, Function(o) o IsNot Nothing AndAlso o.FactoryName = "M1")
+        Dim tree As DevComponents.AdvTree.AdvTree = AppState.CalibrationGlobals.CalibrationMenus(index).ElencoGruppiEOggettiTreeDEV
+        tree.SelectedNode = Nodes(tree.Nodes).First(Function(n) TypeOf n.DataKey Is DescriptorReader.DescriptorLookup.GridRowKey AndAlso CType(n.DataKey, DescriptorReader.DescriptorLookup.GridRowKey).ObjectIndex = objectIndex)
+    End Sub
+
+    ''' <summary>The map opened from a .TAB (bytes 1 to 16, or the values given from byte 8 on) in a window.</summary>
+    Private Shared Sub OpenMap(ByVal index As Integer, ByVal ParamArray values As Integer())
+        Dim bytes As Integer() = Enumerable.Range(1, 16).ToArray()
+        values.CopyTo(bytes, 7)
+        File.WriteAllText("MAP" & index & ".TAB", String.Join(vbCrLf, {bytes.Take(8), bytes.Skip(8)}.Select(Function(line) String.Concat(line.Select(Function(b) b.ToString().PadLeft(4))))) & vbCrLf)
+        DalmeTraDevice.Opened("MAP" & index & ".TAB", index)
+        SelectMap(index)
+    End Sub
 
     ''' <summary>A click on a button of the grid's tool bar (Mono's PerformClick does not raise the bar's ItemClicked).</summary>
     Private Sub Click(ByVal button As String)
@@ -43,7 +47,8 @@ Public Class DalmeTraGridTests
 
     <Fact>
     Public Sub StepUpAndDownOnTheSelectedCellsAndTheirUndo()
-        OpenMap()
+        DalmeTraDevice.UseCalibrationDevice()
+        OpenMap(0)
         Dim grid As DataGridView = DalmeTraStart.Part(Of DataGridView)(window, "Grid_New")
         ' Row 0 and column 0 hold the breakpoints: the first value of the first row and the second of the second.
         Assert.Equal("8", CStr(grid.Rows(1).Cells(1).Value))
@@ -59,5 +64,25 @@ Public Class DalmeTraGridTests
         Click("BUTTON09")
         Assert.Equal(New Byte() {8, 9, 10, 11, 12, 13}, Values())
         Assert.Equal("12", CStr(grid.Rows(2).Cells(2).Value))
+    End Sub
+
+    <Fact>
+    Public Sub CompareWithTheOtherWindowMarksTheDifferingCells()
+        DalmeTraDevice.UseCalibrationDevice()
+        OpenMap(0)
+        OpenMap(1, 8, 9, 10, 11, 20, 13)
+        ' The main window's timer pairs the loaded windows; the compare menu turns on the compare of raw values.
+        Calibration.Comparison.ComparisonHelpers.RefreshMenus(False)
+        Assert.Equal(1, AppState.CalibrationGlobals.Calibrations(0).finestra_confronto)
+        Calibration.Comparison.ComparisonHelpers.CycleCompareMode(ComparisonModes.COMPARE_DISPLAY_ID_VAL)
+        SelectMap(0)
+        SelectMap(1)
+        For Each index As Integer In {0, 1}
+            Dim grid As DataGridView = DalmeTraStart.Part(Of DataGridView)(AppState.CalibrationGlobals.CalibrationMenus(index), "Grid_New")
+            Dim marked = From row As DataGridViewRow In grid.Rows From cell As DataGridViewCell In row.Cells
+                         Where cell.Style.BackColor = Calibration.Comparison.ComparisonHelpers.GetDifferenceColor(1 - index) Select cell.RowIndex & "," & cell.ColumnIndex
+            ' The second value of the map's second row, 12 here and 20 there.
+            Assert.Equal({"2,2"}, marked.ToArray())
+        Next
     End Sub
 End Class
