@@ -63,7 +63,7 @@ Partial Friend Class frmDeviceEditor
         ' CAN_Id value nor any id already in CAN_Id_List. Cancel leaves without adding a row.
         Do
             ReDim NewToAPP_TxT(-1)
-            mess = CaricaDatoAppCAN(frmDeviceEditor_language_table, frmDeviceEditor_messages_table, frmDeviceEditor_language_col, 31, NewToAPP_TxT, "0x" & Hex(ToApp), "", b_Cancel, False)
+            mess = Gestione_InputBox(Me, Text, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 31, NewToAPP_TxT, "0x" & Hex(ToApp), "", b_Cancel, False)
             If b_Cancel = True Then
                 Exit Sub
             End If
@@ -96,7 +96,7 @@ Partial Friend Class frmDeviceEditor
         ' duplicates.
         Do
             ReDim NewXAPP_TxT(-1)
-            mess = CaricaDatoAppCAN(frmDeviceEditor_language_table, frmDeviceEditor_messages_table, frmDeviceEditor_language_col, 32, NewXAPP_TxT, "0x" & Hex(XApp), "", b_Cancel, False)
+            mess = Gestione_InputBox(Me, Text, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 32, NewXAPP_TxT, "0x" & Hex(XApp), "", b_Cancel, False)
             If b_Cancel = True Then
                 Exit Sub
             End If
@@ -111,7 +111,7 @@ Partial Friend Class frmDeviceEditor
         Dim NewToKernel As Integer
         Do
             ReDim NewToKernel_TxT(-1)
-            mess = CaricaDatoAppCAN(frmDeviceEditor_language_table, frmDeviceEditor_messages_table, frmDeviceEditor_language_col, 33, NewToKernel_TxT, "0x" & Hex(ToKernel), "", b_Cancel, False)
+            mess = Gestione_InputBox(Me, Text, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 33, NewToKernel_TxT, "0x" & Hex(ToKernel), "", b_Cancel, False)
             If b_Cancel = True Then
                 Exit Sub
             End If
@@ -126,7 +126,7 @@ Partial Friend Class frmDeviceEditor
         Dim NewXKernel As Integer
         Do
             ReDim NewXKernel_TxT(-1)
-            mess = CaricaDatoAppCAN(frmDeviceEditor_language_table, frmDeviceEditor_messages_table, frmDeviceEditor_language_col, 34, NewXKernel_TxT, "0x" & Hex(XKernel), "", b_Cancel, False)
+            mess = Gestione_InputBox(Me, Text, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 34, NewXKernel_TxT, "0x" & Hex(XKernel), "", b_Cancel, False)
             If b_Cancel = True Then
                 Exit Sub
             End If
@@ -181,7 +181,7 @@ Partial Friend Class frmDeviceEditor
 
         If val = True Then
             Dim frm As FrmListaStringhePlain = New FrmListaStringhePlain
-            Carico_lingua_form(frmDeviceEditor_language_table, frmDeviceEditor_language_col, frm, "frmListaStringhePlain", True)
+            Traduzione_Form_e_Settaggio_Proprietà_Generali_Form(frm, "frmListaStringhePlain")
             frm.Text = GetLangItem("frmDeviceEditor", "LISTTITLE_MASTER_LANGUAGE", Nothing)
             frm.My_CancelVisibility = False
             frm.My_MultiSelectFlag = False
@@ -198,12 +198,12 @@ Partial Friend Class frmDeviceEditor
             Dim row As DataRow
             row = frm.My_List.NewRow
             row.Item("LanguageIndex") = 0
-            row.Item("Language") = LanguageNames(0)
+            row.Item("Language") = SharedVars.LanguageNames(0)
             frm.My_List.Rows.Add(row)
 
             row = frm.My_List.NewRow
             row.Item("LanguageIndex") = 1
-            row.Item("Language") = LanguageNames(1)
+            row.Item("Language") = SharedVars.LanguageNames(1)
             frm.My_List.Rows.Add(row)
 
             frm.My_ColumnNameToSort = ""
@@ -216,7 +216,7 @@ Partial Friend Class frmDeviceEditor
             Dim old_vis1 As Boolean = g_VISIBILITY_FORCED_MODE
             ' The global is forced only while the dialog is open and then restored.
             g_VISIBILITY_FORCED_MODE = True
-            frm.ShowDialog(MainForm)
+            frm.ShowDialog(Me)
             g_VISIBILITY_FORCED_MODE = old_vis1
             frm.Dispose()
 
@@ -246,12 +246,12 @@ Partial Friend Class frmDeviceEditor
                     mb_res = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, _
                                           MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 190, _
                                           {Number_of_changed_records.ToString, _
-                                           LanguageNames(lang1), _
-                                           LanguageNames(lang2), _
+                                           SharedVars.LanguageNames(lang1), _
+                                           SharedVars.LanguageNames(lang2), _
                                            Number_of_columns.ToString, _
-                                           LanguageNames(lang2), _
-                                           LanguageNames(lang1), _
-                                           LanguageNames(lang2)})
+                                           SharedVars.LanguageNames(lang2), _
+                                           SharedVars.LanguageNames(lang1), _
+                                           SharedVars.LanguageNames(lang2)})
                 End If
                 If mb_res = MsgBoxResult.Yes Then
                     VisualizzaMemoryMapByteModificata_pezzo_di_memoria_translation_cambiata(lang, True, Number_of_changed_records, Number_of_columns)
@@ -282,17 +282,17 @@ Partial Friend Class frmDeviceEditor
 
         ' The setting is saved to TabCan and the dependent views are refreshed only when the value
         ' actually changes.
-        If val <> g_DEF_TRANSLATION_DISABLED Then
-            g_DEF_TRANSLATION_DISABLED = val
-            DeviceDataSet.Tables("TabCan").Rows(0).Item("CollapseTranslations") = g_DEF_TRANSLATION_DISABLED
+        If val <> SharedVars.extern_TraslationsAreCollapsed Then
+            SharedVars.extern_TraslationsAreCollapsed = val
+            DeviceDataSet.Tables("TabCan").Rows(0).Item("CollapseTranslations") = SharedVars.extern_TraslationsAreCollapsed
             VisualizzaMemoryMapByteModificata_pezzo_di_memoria()
 
-            GroupsForm.SistemaAspettoTabellaGruppi()
-            MemoryMap.LeggiValoriRecordMemoryMap()
+            GetGroupsControl().SistemaAspettoTabellaGruppi()
+            GetMemoryControl().LeggiValoriRecordMemoryMap()
         End If
 
         ' Keeps the editor checkbox in step with the global setting.
-        Me.TranslationDisabled.Checked = g_DEF_TRANSLATION_DISABLED
+        Me.TranslationDisabled.Checked = SharedVars.extern_TraslationsAreCollapsed
 
     End Sub
 

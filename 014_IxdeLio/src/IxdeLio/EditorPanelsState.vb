@@ -35,22 +35,10 @@ End Class
 End Namespace
 
 Namespace IxdeLio
-Partial Class GroupsControl
-    Private DeviceEditorReadyToWork As Boolean
-End Class
-End Namespace
-
-Namespace IxdeLio
 Partial Class IncrementsControl
     Private Bloccodone_eventi As Boolean
     Private FreezeFormeChannels As Boolean
     Private PermetteModificare As Boolean
-End Class
-End Namespace
-
-Namespace IxdeLio
-Partial Class InterfaceControl
-    Private Form_inuse As Boolean
 End Class
 End Namespace
 
@@ -62,6 +50,7 @@ End Namespace
 
 Namespace IxdeLio
 Partial Class Memory_Control
+    Private ServerOnClient As Boolean
     Private AbilitazioniInFunzioneDiExpertMode As Boolean
     Private DuranteInizializzazione As Boolean
     Private MMReadyToWork As Boolean
@@ -104,24 +93,24 @@ End Class
 End Namespace
 
 Namespace fCLw40Oveky4EmgcmsmN
-Partial Class DistribuzioneCanId
-    Private form_already_loaded As Boolean
-End Class
-End Namespace
-
-Namespace fCLw40Oveky4EmgcmsmN
 Partial Class frmDeviceEditor
     Private CTSP_Running As Boolean
     Private CheckStart As Boolean
     Private ControlloDatiTabPageELF As Boolean
-    Private DBEditEnabled As Boolean
     Private EnableAutomaticValidation As Boolean
-    Private EventiAbilitati As Boolean
-    Private ExpertModeActive As Boolean
+    Friend ExpertModeActive As Boolean
     Private FeatureAddNewItem As Boolean
     Private FixedInternalNameModified As Boolean
-    Private IsElfOriented As Boolean
-    Private LockEvents As Boolean
-    Private UseElf As Boolean
+    Private FontScale As Single
+    Private BASE_24X24, BASE_BUTTONS, BASE_24X24B, BASE_32X32B As Single
+    Private Dat_calcolated2(6, 100) As Boolean
+    Private ImageListTabella As ImageList
+    Private PrintMemoryMap, PrintMemoryMap_KERNEL1 As Boolean
+    Private ChannelsHaveASAPName As Boolean
+    Private Select_TabPage_0_Signal As Boolean
+    Private version_exteneddevicedatabase As CalneZa.VersionModule.MyVersion
+    Private NOREAD_DB, IsRebuilding, UserClick, bIgnora_LoadProject_RaiseEvent, GRUPPO_AFFERENTE_MSGBOX, FromHandlerNotOking As Boolean
+    Private MustSetELFKernelFlag, MustSetKernelFlag As Boolean
+    Private g_VISIBILITY_FORCED_MODE As Boolean
 End Class
 End Namespace

@@ -5,7 +5,7 @@ Namespace IxdeLio
 ''' <summary>
 ''' Edits the CalibrationFormulas rows of DEV_TABLE through the BindingSource attached to
 ''' Formulas_Navigator. Every edit goes straight into the row and is followed by CaricaPagina(True)
-''' and SetTabellaDirty().
+''' and SetChangedflag(True).
 ''' </summary>
 Public Class FormulasControl
     ''' <summary>
@@ -19,7 +19,7 @@ Public Class FormulasControl
         Dim fld As String
         ' Message 22 prompts for the new name, starting from the current ID. A cancel, an error or
         ' an empty result changes nothing.
-        fld = FixString(FILE_LINGUA, SECTIONFORM, LINGUA_CORRENTE, 22, {}, FORMULA_ID.Text, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_-", er, False).ToUpper
+        fld = Filtered_Gestione_InputBox(SharedVars, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 22, {}, FORMULA_ID.Text, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_-", er, False).ToUpper
         If er Then Exit Sub
         If fld = "" Then Exit Sub
         ValidaNuovoNomeFormula(fld)
@@ -62,7 +62,7 @@ Public Class FormulasControl
                 Dim fr As String = "ID='" & new_nome_Formula & "'"
                 ' A True result is taken as a name clash: message 11 is shown and nothing is
                 ' changed.
-                If CaricaPaginaRicerca("CalibrationFormulas", fr, new_nome_Formula, cur_nome_Formula) Then
+                If uTrovaRecord("CalibrationFormulas", fr, new_nome_Formula, cur_nome_Formula) Then
                     Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 11, {""})
                     Cursor.Current = cur
                     In_SUBMIT_FormulaID = False
@@ -138,7 +138,7 @@ Public Class FormulasControl
             End If
 
             ' The table is marked dirty even when the CalibrationFormulas lookup finds no row.
-            SetTabellaDirty()
+            SetChangedflag(True)
             Cursor.Current = cur
             In_SUBMIT_FormulaID = False
             Formulas_Navigator_text.Enabled = Not In_SUBMIT_FormulaID
@@ -157,7 +157,7 @@ Public Class FormulasControl
             Dim CanDelete As Boolean = True
             Dim strcan As String = ""
             Dim listaReferenze As New List(Of RelatedObjectsType)
-            trova_riferimento(DeviceDataSet, Formuladaeliminare, listaReferenze)
+            trova_riferimento_formula(Formuladaeliminare, CurrentCalibrationTypeID, listaReferenze)
             CanDelete = (listaReferenze.Count = 0)
             If Not CanDelete Then
                 ' Sized to Count - 1 because a VB array bound is the last index. For example, 3
@@ -173,7 +173,7 @@ Public Class FormulasControl
                 ' only marked Deleted until changes are accepted.
                 CType(row_temp, DataRow).Delete()
                 CaricaPagina(True)
-                SetTabellaDirty()
+                SetChangedflag(True)
                 CambiaRecordSecco()
             End If
         End If
@@ -185,10 +185,10 @@ Public Class FormulasControl
     ''' </summary>
     Private Sub AggiornaNavigationBar()
         If Formulas_Navigator.BindingSource IsNot Nothing Then
-            Formulas_Navigator_Elimina.Enabled = (g_chartino.Formulas_Navigator.BindingSource.Count > 0)
-            Formulas_Navigator_EliminaInutilizzati.Enabled = (g_chartino.Formulas_Navigator.BindingSource.Count > 0)
-            BUTTON_CHANGEFormulaNAME.Enabled = (g_chartino.Formulas_Navigator.BindingSource.Count > 0)
-            If g_chartino.Formulas_Navigator.BindingSource.Count = 0 Then
+            Formulas_Navigator_Elimina.Enabled = (GetFormulasControl().Formulas_Navigator.BindingSource.Count > 0)
+            Formulas_Navigator_EliminaInutilizzati.Enabled = (GetFormulasControl().Formulas_Navigator.BindingSource.Count > 0)
+            BUTTON_CHANGEFormulaNAME.Enabled = (GetFormulasControl().Formulas_Navigator.BindingSource.Count > 0)
+            If GetFormulasControl().Formulas_Navigator.BindingSource.Count = 0 Then
                 FORMULA_ID.Text = ""
                 FORMULA_CONTENT.Enabled = False
                 FORMULA_NOTES.Enabled = False
@@ -231,7 +231,7 @@ Public Class FormulasControl
         ' switched to AllCells once, at the end.
         FormulaRelatedObjectsList.Visible = False
         FormulaRelatedObjectsList.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
-        If ACTUAL_DEVICE_LOADED Then
+        If DeviceDataSet IsNot Nothing Then
             Try
                 If Formulas_Navigator.BindingSource IsNot Nothing Then
                     If Formulas_Navigator.BindingSource.Current IsNot Nothing Then
@@ -239,7 +239,7 @@ Public Class FormulasControl
                         Dim ID_Corrente As String = riga.Item("ID")
                         If ID_Corrente <> "" Then
                             Dim listaReferenze As New List(Of RelatedObjectsType)
-                            trova_riferimento_formula(ID_Corrente, DEVICETYPEID, listaReferenze)
+                            trova_riferimento_formula(ID_Corrente, CurrentCalibrationTypeID, listaReferenze)
                             If listaReferenze.Count > 0 Then
                                 ' Adds Count empty rows at once. The loop then fills them by
                                 ' position through i_inList.
@@ -250,7 +250,7 @@ Public Class FormulasControl
                                     ' Rows whose DESCRIPTOR equals DEVICETYPEID or is empty are
                                     ' painted white. All other rows are gray, and AttivaOggetto
                                     ' refuses to jump from a gray row.
-                                    Dim InvalidReferenced As Boolean = (R.DESCRIPTOR = DEVICETYPEID) Or (R.DESCRIPTOR = "")
+                                    Dim InvalidReferenced As Boolean = (R.DESCRIPTOR = CurrentCalibrationTypeID) Or (R.DESCRIPTOR = "")
                                     Dim icell As DataGridViewCell
                                     For Each icell In FormulaRelatedObjectsList.Rows(i_inList).Cells
                                         If Not InvalidReferenced Then
@@ -332,11 +332,11 @@ Public Class FormulasControl
         Do
             Dim msg(-1) As String
             ' Names are limited to letters, digits, "_" and "-", then upper-cased.
-            nome_Formula = FixString(FILE_LINGUA, SECTIONFORM, LINGUA_CORRENTE, 24, msg, nome_Formula, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_-", er2, False).ToUpper
+            nome_Formula = Filtered_Gestione_InputBox(SharedVars, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 24, msg, nome_Formula, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_-", er2, False).ToUpper
             If er2 Then Exit Sub
             If nome_Formula = "" Then Exit Sub
             Dim filtro_ric As String = "ID='" & nome_Formula & "'"
-            If CaricaPaginaRicerca("CalibrationFormulas", filtro_ric, nome_Formula, "") Then
+            If uTrovaRecord("CalibrationFormulas", filtro_ric, nome_Formula, "") Then
                 Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 11, {""})
             Else
                 Exit Do
@@ -344,15 +344,15 @@ Public Class FormulasControl
         Loop
         Dim lVarNewRow As DataRow = DeviceDataSet.Tables.Item(nomeTabella).NewRow()
         lVarNewRow.Item("ID") = nome_Formula
-        lVarNewRow.Item("CalibrationTypeID") = DEVICETYPEID
+        lVarNewRow.Item("CalibrationTypeID") = CurrentCalibrationTypeID
         lVarNewRow.Item("Formula") = Formula
         lVarNewRow.Item("InverseFormula") = InverseFormula
         DeviceDataSet.Tables.Item(nomeTabella).Rows.Add(lVarNewRow)
         ' Setting Position to the last table index selects the new row only while the binding list
         ' shows table rows in insertion order.
-        g_chartino.Formulas_Navigator.BindingSource.Position = DeviceDataSet.Tables.Item(nomeTabella).Rows.Count - 1
+        GetFormulasControl().Formulas_Navigator.BindingSource.Position = DeviceDataSet.Tables.Item(nomeTabella).Rows.Count - 1
         CaricaPagina(True)
-        SetTabellaDirty()
+        SetChangedflag(True)
         CambiaRecordSecco()
     End Sub
     ''' <summary>
@@ -364,13 +364,13 @@ Public Class FormulasControl
         If Not frmDeviceEditor.Enabled Then Exit Sub
         ' Tab order is switched on for the copy, and its previous state is restored after it.
         Dim ABIL_OLD As Boolean = TabOrderAbilitato(True)
-        If CaricamentoInCorso Then
+        If VariabiliLocali.CaricamentoInCorso Then
             If Formulas_Navigator.BindingSource IsNot Nothing Then
                 If Formulas_Navigator.BindingSource.List.Count > 0 Then
 
-                    g_chartino.FORMULA_CONTENT.Text = StringaNonNull(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row, "Formula")
-                    g_chartino.INVERSEFORMULA_CONTENT.Text = StringaNonNull(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row, "InverseFormula")
-                    g_chartino.FORMULA_NOTES.Text = StringaNonNull(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row, "Notes")
+                    GetFormulasControl().FORMULA_CONTENT.Text = StringaNonNull(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row, "Formula")
+                    GetFormulasControl().INVERSEFORMULA_CONTENT.Text = StringaNonNull(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row, "InverseFormula")
+                    GetFormulasControl().FORMULA_NOTES.Text = StringaNonNull(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row, "Notes")
 
                 End If
             End If
@@ -419,7 +419,7 @@ Public Class FormulasControl
         ' Main_Form must be enabled again before CambiaRecordSecco, which returns without doing
         ' anything while Main_Form is disabled.
         frmDeviceEditor.Enabled = True
-        SetTabellaDirty()
+        SetChangedflag(True)
         CambiaRecordSecco()
     End Sub
 
@@ -452,7 +452,7 @@ Public Class FormulasControl
         ' formula and whose Var_FormulaID is empty. For example, type T1 and formula LIN give
         ' "(CalibrationTypeID='T1') AND (Var_ScalingID='LIN') AND (Var_FormulaID='') AND
         ' (IsArray=False)". A null Var_FormulaID does not compare equal to '' in this filter.
-        Dim selectionString As String = "(CalibrationTypeID='" & DEVICETYPEID & "') AND (Var_ScalingID='" & NOMEFormulaCorrenteInForm() & "') AND (Var_FormulaID='') AND (IsArray=False)"
+        Dim selectionString As String = "(CalibrationTypeID='" & CurrentCalibrationTypeID & "') AND (Var_ScalingID='" & FORMULA_ID.Text & "') AND (Var_FormulaID='') AND (IsArray=False)"
         AvailableVariables.Items.Clear()
         For Each externalvar As DataRow In DeviceDataSet.Tables("CalibrationValues").Select(selectionString)
             AvailableVariables.Items.Add(externalvar("FactoryName"))
@@ -488,34 +488,34 @@ Public Class FormulasControl
         If Formulas_Navigator.BindingSource.Current Is Nothing Then Exit Sub
         ' Returning when the text already equals the row value keeps the fields loaded by
         ' CambiaRecordSecco from rewriting the row or marking the table dirty.
-        If CStr(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("Formula")) = g_chartino.FORMULA_CONTENT.Text Then Exit Sub
-        CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("Formula") = g_chartino.FORMULA_CONTENT.Text
+        If CStr(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("Formula")) = GetFormulasControl().FORMULA_CONTENT.Text Then Exit Sub
+        CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("Formula") = GetFormulasControl().FORMULA_CONTENT.Text
         CaricaPagina(True)
-        SetTabellaDirty()
+        SetChangedflag(True)
         AggiornaNavigationBar()
     End Sub
 
     Private Sub INVERSEFORMULA_CONTENT_TextChanged(sender As Object, e As EventArgs) Handles INVERSEFORMULA_CONTENT.TextChanged
         If Formulas_Navigator.BindingSource.Current Is Nothing Then Exit Sub
-        If CStr(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("InverseFormula")) = g_chartino.INVERSEFORMULA_CONTENT.Text Then Exit Sub
-        CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("InverseFormula") = g_chartino.INVERSEFORMULA_CONTENT.Text
+        If CStr(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("InverseFormula")) = GetFormulasControl().INVERSEFORMULA_CONTENT.Text Then Exit Sub
+        CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("InverseFormula") = GetFormulasControl().INVERSEFORMULA_CONTENT.Text
         CaricaPagina(True)
-        SetTabellaDirty()
+        SetChangedflag(True)
         AggiornaNavigationBar()
     End Sub
 
     Private Sub Formula_Notes_TextChanged(sender As Object, e As EventArgs) Handles FORMULA_NOTES.TextChanged
         If Formulas_Navigator.BindingSource.Current Is Nothing Then Exit Sub
-        If CStr(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("Notes")) = g_chartino.FORMULA_NOTES.Text Then Exit Sub
-        CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("Notes") = g_chartino.FORMULA_NOTES.Text
+        If CStr(CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("Notes")) = GetFormulasControl().FORMULA_NOTES.Text Then Exit Sub
+        CType(Formulas_Navigator.BindingSource.Current, DataRowView).Row.Item("Notes") = GetFormulasControl().FORMULA_NOTES.Text
         CaricaPagina(True)
-        SetTabellaDirty()
+        SetChangedflag(True)
         AggiornaNavigationBar()
     End Sub
 
     Private Sub RICERCATO_formula_KeyDown(sender As Object, e As KeyEventArgs) Handles RICERCATO_Formula.KeyDown
         If e.KeyCode = Keys.Enter Then
-            MovimentaSecondoRicerca(RICERCATO_Formula.Text, Formulas_Navigator)
+            GeneralControlFind(RICERCATO_Formula.Text, Formulas_Navigator)
         End If
     End Sub
 
@@ -543,53 +543,53 @@ Public Class FormulasControl
                 Select Case CStr(FormulaRelatedObjectsList.CurrentRow.Cells.Item("TableName").Value)
                     Case "Channels"
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageChannels")
-                        For i As Integer = 0 To g_Channels.ChannelsNavigator.BindingSource.Count - 1
-                            Dim row As DataRow = CType(g_Channels.ChannelsNavigator.BindingSource.List(i), DataRowView).Row
+                        For i As Integer = 0 To GetChannelsControl().ChannelsNavigator.BindingSource.Count - 1
+                            Dim row As DataRow = CType(GetChannelsControl().ChannelsNavigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("TabAdr")) = offset_add Then
-                                g_Channels.ChannelsNavigator.BindingSource.Position = i
+                                GetChannelsControl().ChannelsNavigator.BindingSource.Position = i
                                 Exit For
                             End If
                         Next
                     Case "CalibrationValues"
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationValues")
-                        For i As Integer = 0 To g_Values.Values_Navigator.BindingSource.Count - 1
-                            Dim row As DataRow = CType(g_Values.Values_Navigator.BindingSource.List(i), DataRowView).Row
+                        For i As Integer = 0 To GetCalibrationValuesControl().Values_Navigator.BindingSource.Count - 1
+                            Dim row As DataRow = CType(GetCalibrationValuesControl().Values_Navigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("OffsetByte")) = offset_add Then
-                                g_Values.Values_Navigator.BindingSource.Position = i
+                                GetCalibrationValuesControl().Values_Navigator.BindingSource.Position = i
                                 Exit For
                             End If
                         Next
                     Case "CalibrationCurves"
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCurves")
-                        For i As Integer = 0 To g_Curves.MyNavigator.BindingSource.Count - 1
-                            Dim row As DataRow = CType(g_Curves.MyNavigator.BindingSource.List(i), DataRowView).Row
+                        For i As Integer = 0 To GetCalibrationCurvesControl().MyNavigator.BindingSource.Count - 1
+                            Dim row As DataRow = CType(GetCalibrationCurvesControl().MyNavigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("OffsetByte")) = offset_add Then
-                                g_Curves.MyNavigator.BindingSource.Position = i
-                                g_Curves.ArrayTabControl.SelectedTab = g_Curves.ArrayTabControl.Tabs(DimensionIndexToTabIndex(Dimension_Index))
+                                GetCalibrationCurvesControl().MyNavigator.BindingSource.Position = i
+                                GetCalibrationCurvesControl().ArrayTabControl.SelectedTab = GetCalibrationCurvesControl().ArrayTabControl.Tabs(DimensionIndexToTabIndex(Dimension_Index))
                                 Exit For
                             End If
                         Next
                     Case "CalibrationMaps"
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationMaps")
-                        For i As Integer = 0 To g_Maps.MyNavigator.BindingSource.Count - 1
-                            Dim row As DataRow = CType(g_Maps.MyNavigator.BindingSource.List(i), DataRowView).Row
+                        For i As Integer = 0 To GetCalibrationMapsControl().MyNavigator.BindingSource.Count - 1
+                            Dim row As DataRow = CType(GetCalibrationMapsControl().MyNavigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("OffsetByte")) = offset_add Then
-                                g_Maps.MyNavigator.BindingSource.Position = i
-                                g_Maps.ArrayTabControl.SelectedTab = g_Maps.ArrayTabControl.Tabs(DimensionIndexToTabIndex(Dimension_Index))
+                                GetCalibrationMapsControl().MyNavigator.BindingSource.Position = i
+                                GetCalibrationMapsControl().ArrayTabControl.SelectedTab = GetCalibrationMapsControl().ArrayTabControl.Tabs(DimensionIndexToTabIndex(Dimension_Index))
                                 Exit For
                             End If
                         Next
                     Case "CalibrationCuboids"
                         frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageCalibrations")
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationCuboids")
-                        For i As Integer = 0 To g_Cuboids.MyNavigator.BindingSource.Count - 1
-                            Dim row As DataRow = CType(g_Cuboids.MyNavigator.BindingSource.List(i), DataRowView).Row
+                        For i As Integer = 0 To GetCalibrationCuboidsControl().MyNavigator.BindingSource.Count - 1
+                            Dim row As DataRow = CType(GetCalibrationCuboidsControl().MyNavigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("OffsetByte")) = offset_add Then
-                                g_Cuboids.MyNavigator.BindingSource.Position = i
-                                g_Cuboids.ArrayTabControl.SelectedTab = g_Cuboids.ArrayTabControl.Tabs(DimensionIndexToTabIndex(Dimension_Index))
+                                GetCalibrationCuboidsControl().MyNavigator.BindingSource.Position = i
+                                GetCalibrationCuboidsControl().ArrayTabControl.SelectedTab = GetCalibrationCuboidsControl().ArrayTabControl.Tabs(DimensionIndexToTabIndex(Dimension_Index))
                                 Exit For
                             End If
                         Next
@@ -600,11 +600,11 @@ Public Class FormulasControl
                         ' already changed and nothing else happens.
                         If frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes") Is Nothing Then Exit Sub
                         frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationSharedAxes")
-                        For i As Integer = 0 To g_SharedAxes.MyNavigator.BindingSource.Count - 1
-                            Dim row As DataRow = CType(g_SharedAxes.MyNavigator.BindingSource.List(i), DataRowView).Row
+                        For i As Integer = 0 To GetCalibrationSharedAxesControl().MyNavigator.BindingSource.Count - 1
+                            Dim row As DataRow = CType(GetCalibrationSharedAxesControl().MyNavigator.BindingSource.List(i), DataRowView).Row
                             If CInt(row.Item("OffsetByte")) = offset_add Then
-                                g_SharedAxes.MyNavigator.BindingSource.Position = i
-                                g_SharedAxes.ArrayTabControl.SelectedTab = g_SharedAxes.ArrayTabControl.Tabs(DimensionIndexToTabIndex(Dimension_Index))
+                                GetCalibrationSharedAxesControl().MyNavigator.BindingSource.Position = i
+                                GetCalibrationSharedAxesControl().ArrayTabControl.SelectedTab = GetCalibrationSharedAxesControl().ArrayTabControl.Tabs(DimensionIndexToTabIndex(Dimension_Index))
                                 Exit For
                             End If
                         Next
@@ -627,12 +627,12 @@ Public Class FormulasControl
         ' This call is required by the designer.
         InitializeComponent()
 
-        AddHandler RICERCATO_Formula.Control.PreviewKeyDown, AddressOf SearchTextBox_PreviewKeyDown
+        AddHandler RICERCATO_Formula.Control.PreviewKeyDown, AddressOf Ricerca_PreviewKeyDown
 
-        RICERCATO_Formula.ToolTipText = TXT27
+        RICERCATO_Formula.ToolTipText = GetLangItem("frmDeviceEditor", "TXT27", Nothing)
 
-        InitTXT23(Me)
-        Carico_lingua_form(FILE_LINGUA, LINGUA_CORRENTE, Me, "frmDeviceEditor", True)
+        ImpostaControllo(Me)
+        Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, "frmDeviceEditor", True)
 
         Formula_Help.Text = GetLangItem("ToolTip", "CALIBRATIONBASEDSCALING", New String() {})
         ' Add any initialization after the InitializeComponent() call.
@@ -642,7 +642,7 @@ Public Class FormulasControl
         Formulas_Navigator_Elimina.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE", Nothing)
         Formulas_Navigator_EliminaInutilizzati.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE_UNUSED", Nothing)
 
-        SetToolStripNavigation(Formulas_Navigator)
+        ImpostaNavigator(Formulas_Navigator)
         ' Until a BindingSource is attached, this leaves delete, rename and editing disabled.
         AggiornaNavigationBar()
     End Sub

@@ -55,7 +55,7 @@ Public Class FrmSpecialFunctions
         RendiInvisibiliControlliInRigaX(3)
         RendiInvisibiliControlliInRigaX(4)
         RendiInvisibiliControlliInRigaX(5)
-        If Gestione_interleaving_BRISATIX = False Then
+        If Gestione_interleaving_ECT = False Then
             ' The oscilloscope row is shown only when Gestione_interleaving_BRISATIX is set.
             RendiInvisibiliControlliInRigaX(7)
         End If
@@ -149,11 +149,11 @@ Public Class FrmSpecialFunctions
         If DeviceDataSet.Tables.Contains("TabDatalogger") Then
             ' Removing asks for confirmation first. Answering No leaves the table and the flags
             ' untouched.
-            Dim result As MsgBoxResult = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 68, LabelDatalogger.Text)
+            Dim result As MsgBoxResult = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 68, {LabelDatalogger.Text})
 
             If result = MsgBoxResult.Yes Then
                 DeviceDataSet.Tables.Remove("TabDatalogger")
-                Segna_Come_Modificato(True)
+                SetChangedflag(True)
                 ModificheSuFileOPF = True
                 Modifiche_string_OPF += vbCrLf & "TabDatalogger" & " was removed"
                 Aggiungi_stringa_a_LOG_window()
@@ -165,10 +165,10 @@ Public Class FrmSpecialFunctions
 
             ' Only files directly in the templates folder whose names end in
             ' dataloggertemplate.XML are offered.
-            RicercaFilesInDirectory(GET_Directory_Installation_BRISATIX("") & "\templates", "*" & "dataloggertemplate.XML", filenames)
+            RicercaFilesInDirectory(GET_Directory_Installation_ECT("") & "\templates", "*" & "dataloggertemplate.XML", filenames)
             Dim _Form_lista_strighe_a_scelta As New FrmListaStringhePlain
 
-            Carico_lingua_form(sFunzione, Id_form_corrente, _Form_lista_strighe_a_scelta, "frmListaStringhePlain", True)
+            Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, _Form_lista_strighe_a_scelta, "frmListaStringhePlain", True)
 
             Dim XMLfullpath As String = ""
             _Form_lista_strighe_a_scelta.Text = "Template"
@@ -197,19 +197,19 @@ Public Class FrmSpecialFunctions
 
             _Form_lista_strighe_a_scelta.CaricaValori()
 
-            Dim Manual_mode_value As Boolean = Manual_mode
+            Dim Manual_mode_value As Boolean = SharedVars.extern_DialogIsActive
 
 
             ' Manual_mode is forced on only while the picker is open, then restored to its
             ' previous value.
-            Manual_mode = True
-            _Form_lista_strighe_a_scelta.ShowDialog(FrmMain)
-            Manual_mode = Manual_mode_value
+            SharedVars.extern_DialogIsActive = True
+            _Form_lista_strighe_a_scelta.ShowDialog(frmDeviceEditor)
+            SharedVars.extern_DialogIsActive = Manual_mode_value
 
             ' My_Record stays Nothing when no template is chosen, and then nothing is added.
             If _Form_lista_strighe_a_scelta.My_Record IsNot Nothing Then
                 ' The path is rebuilt from the listed name without its extension plus ".XML".
-                XMLfullpath = GET_Directory_Installation_BRISATIX("") & "\templates\" & _Form_lista_strighe_a_scelta.My_Record(0)("Template") & ".XML"
+                XMLfullpath = GET_Directory_Installation_ECT("") & "\templates\" & _Form_lista_strighe_a_scelta.My_Record(0)("Template") & ".XML"
                 AggiungiTabellaDaXML("TabDatalogger", XMLfullpath)
                 Aggiungi_stringa_a_LOG_window()
                 VerificaAttivazioneFunzioniSpeciali()
@@ -246,7 +246,7 @@ Public Class FrmSpecialFunctions
             Dim ds_new As New DataSet
             ds_new.ReadXml(nomeXML)
             If Not ds_new.Tables.Contains(nometabella) Then
-                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 69, nometabella)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 69, {nometabella})
                 Exit Sub
             End If
 
@@ -257,7 +257,7 @@ Public Class FrmSpecialFunctions
 
             CopyTables(ds_new.Tables(nometabella), DeviceDataSet.Tables(nometabella), "")
 
-            Segna_Come_Modificato(True)
+            SetChangedflag(True)
             ModificheSuFileOPF = True
             Modifiche_string_OPF += vbCrLf & nometabella & " was added"
 
@@ -279,11 +279,11 @@ Public Class FrmSpecialFunctions
 
                 End If
                 DeviceDataSet.Tables("ELFData").Rows(0)("ArrayGroupingFlag") = True
-                Segna_Come_Modificato(True)
+                SetChangedflag(True)
             End If
         Else
             DeviceDataSet.Tables("ELFData").Rows(0)("ArrayGroupingFlag") = False
-            Segna_Come_Modificato(True)
+            SetChangedflag(True)
         End If
         ' The image is read back from the data rather than assumed. With more than one ELFData row
         ' it therefore stays off.
@@ -328,7 +328,7 @@ Public Class FrmSpecialFunctions
                 End Try
 
 
-                Segna_Come_Modificato(True)
+                SetChangedflag(True)
                 AutomaticDescriptorSelectorPictureBox.Image = My.Resources.qoff
             Else
                 ' SelectorVariableOffset is the column the on/off state is judged by. The other
@@ -336,7 +336,7 @@ Public Class FrmSpecialFunctions
                 DeviceDataSet.Tables("CalibrationTypes").Columns.Add(AggiungiCampo("SelectorVariableOffset", 10, ""))
                 DeviceDataSet.Tables("CalibrationTypes").Columns.Add(AggiungiCampo("SelectorVariableSize", 4, 0))
                 DeviceDataSet.Tables("CalibrationTypes").Columns.Add(AggiungiCampo("SelectorVariableValue", 4, 0))
-                Segna_Come_Modificato(True)
+                SetChangedflag(True)
                 AutomaticDescriptorSelectorPictureBox.Image = My.Resources.qon
 
             End If
@@ -354,7 +354,7 @@ Public Class FrmSpecialFunctions
     ''' the dialog once TornadoIntodalManuale is set.
     ''' </summary>
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles TimerChiusura.Tick
-        If TornadoIntodalManuale = True Then
+        If ChiusuraAutomatica = True Then
             Try
                 Me.Close()
             Catch ex As Exception
@@ -368,26 +368,26 @@ Public Class FrmSpecialFunctions
     End Sub
     Private Sub OscilloscopePictureBox_Click(sender As Object, e As EventArgs) Handles OscilloscopePictureBox.Click
         If DeviceDataSet.Tables.Contains("TabOscilloscope") Then
-            Dim result As MsgBoxResult = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 68, LabelOscilloscope.Text)
+            Dim result As MsgBoxResult = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 68, {LabelOscilloscope.Text})
 
             If result = MsgBoxResult.Yes Then
                 DeviceDataSet.Tables.Remove("TabOscilloscope")
-                Segna_Come_Modificato(True)
+                SetChangedflag(True)
                 ModificheSuFileOPF = True
                 Modifiche_string_OPF += vbCrLf & "TabOscilloscope" & " was removed"
                 ' The oscilloscope tables are refreshed after both removing and adding
                 ' TabOscilloscope.
-                AggiornaTabelleOscilloscopio()
+                VerificaAttivazioneFunzioniSpeciali()
                 VerificaAttivazioneFunzioniSpeciali()
 
             End If
         Else
             Dim filenames As New List(Of String)
 
-            RicercaFilesInDirectory(GET_Directory_Installation_BRISATIX("") & "\templates", "*" & "oscilloscopetemplate.XML", filenames)
+            RicercaFilesInDirectory(GET_Directory_Installation_ECT("") & "\templates", "*" & "oscilloscopetemplate.XML", filenames)
             Dim _Form_lista_strighe_a_scelta As New FrmListaStringhePlain
 
-            Carico_lingua_form(sFunzione, Id_form_corrente, _Form_lista_strighe_a_scelta, "frmListaStringhePlain", True)
+            Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, _Form_lista_strighe_a_scelta, "frmListaStringhePlain", True)
 
             Dim XMLfullpath As String = ""
             _Form_lista_strighe_a_scelta.Text = "Template"
@@ -416,24 +416,24 @@ Public Class FrmSpecialFunctions
 
             _Form_lista_strighe_a_scelta.CaricaValori()
 
-            Dim Manual_mode_value As Boolean = Manual_mode
+            Dim Manual_mode_value As Boolean = SharedVars.extern_DialogIsActive
 
 
-            Manual_mode = True
-            _Form_lista_strighe_a_scelta.ShowDialog(FrmMain)
-            Manual_mode = Manual_mode_value
+            SharedVars.extern_DialogIsActive = True
+            _Form_lista_strighe_a_scelta.ShowDialog(frmDeviceEditor)
+            SharedVars.extern_DialogIsActive = Manual_mode_value
 
             If _Form_lista_strighe_a_scelta.My_Record IsNot Nothing Then
-                XMLfullpath = GET_Directory_Installation_BRISATIX("") & "\templates\" & _Form_lista_strighe_a_scelta.My_Record(0)("Template") & ".XML"
+                XMLfullpath = GET_Directory_Installation_ECT("") & "\templates\" & _Form_lista_strighe_a_scelta.My_Record(0)("Template") & ".XML"
                 AggiungiTabellaDaXML("TabOscilloscope", XMLfullpath)
-                AggiornaTabelleOscilloscopio()
+                VerificaAttivazioneFunzioniSpeciali()
                 VerificaAttivazioneFunzioniSpeciali()
             End If
             _Form_lista_strighe_a_scelta.Dispose()
 
         End If
         ' This runs after every click, including a cancelled confirmation or picker.
-        AggiornaID_Tabella_Deviceset_OPF()
+        VerificaAttivazioneFunzioniSpeciali()
 
     End Sub
 
@@ -441,7 +441,7 @@ Public Class FrmSpecialFunctions
         If DeviceDataSet.Tables.Contains("CAN_Id_List") Then
             ' Unlike the datalogger and oscilloscope, this removal asks for no confirmation.
             DeviceDataSet.Tables.Remove("CAN_Id_List")
-            Segna_Come_Modificato(True)
+            SetChangedflag(True)
             ModificheSuFileOPF = True
             Modifiche_string_OPF += vbCrLf & "CAN_Id_List" & " was removed"
             MultiDevicePictureBox.Image = My.Resources.qoff
@@ -468,7 +468,7 @@ Public Class FrmSpecialFunctions
         End If
 
         DeviceDataSet.Tables.Add(t)
-        Segna_Come_Modificato(True)
+        SetChangedflag(True)
         MultiDevicePictureBox.Image = My.Resources.qon
     End Sub
 End Class

@@ -134,7 +134,7 @@ Partial Public Class Values_Control
                                         ' swallowed, and Modified is still set below.
                                         If CInt(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("SubType")) <> InputSubTypeCodeNumber Then
                                             CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("SubType") = InputSubTypeCodeNumber
-                                            ImpostaModificheNonSalvate(True)
+                                            SetChangedflag(True)
                                             RichiamaSalvataggioLayout()
                                         End If
                                     Catch ex As Exception
@@ -192,7 +192,7 @@ Partial Public Class Values_Control
                             ' set the check state
                             CType(Values_Navigator.BindingSource.Current, DataRowView).Row(propertyItem.Name) = checkState
 
-                            ImpostaModificheNonSalvate(True)
+                            SetChangedflag(True)
                             RichiamaSalvataggioLayout()
                             SetAllColumnTypeModifiedToDefault(VALUES_ALL)
 
@@ -237,7 +237,7 @@ Partial Public Class Values_Control
                                 Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 90)
                                 acceptedTypeCodeNumber = CInt(cvRow("Type"))
                             Else
-                                newToolTip = MainFormWrapper.Msg("ToolTip", "NAMEANDDATEFIELD_CONVENTION")
+                                newToolTip = GetLangItem("ToolTip", "NAMEANDDATEFIELD_CONVENTION")
                             End If
                         End If
 
@@ -344,9 +344,8 @@ Partial Public Class Values_Control
     ''' step. It is never switched off here.
     ''' </summary>
     Private Sub Values_Pulsante_validazione_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Values_Pulsante_validazione.Click
-        If Not CalibrationValueProxy.AutomaticValidationIsEnabled Then
-            CalibrationValueProxy.AutomaticValidationIsEnabled = True
-            MainFormWrapper.MainFormRef.AutomaticValidationIsEnabled.Checked = CalibrationValueProxy.AutomaticValidationIsEnabled
+        If Not frmDeviceEditor.AutomaticValidationIsEnabled.Checked Then
+            frmDeviceEditor.AutomaticValidationIsEnabled.Checked = True
         End If
         Refresh_Validate_Values()
     End Sub
@@ -461,7 +460,7 @@ Partial Public Class Values_Control
                     IsRefreshingAll = False
                     SetAllFormsUserControlsReadOnly(WereReadOnly)
 
-                    ImpostaModificheNonSalvate(True)
+                    SetChangedflag(True)
                     RichiamaSalvataggioLayout()
                     ' The flag passed is whether any value is left for the current
                     ' CalibrationTypeID.

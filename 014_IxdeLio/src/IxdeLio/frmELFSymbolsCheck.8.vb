@@ -17,7 +17,7 @@ Partial Public Class FrmELFSymbolsCheck
     Dim CBR() As Byte
 
     ''' <summary>
-    ''' Lets the user pick several ELF symbols and adds one record per symbol to TableInTraduzione.
+    ''' Lets the user pick several ELF symbols and adds one record per symbol to CurrentTable.
     ''' Each record's type and size are derived from the table name and the symbol.
     ''' </summary>
     Public Sub CaricaMulti()
@@ -32,24 +32,24 @@ Partial Public Class FrmELFSymbolsCheck
 
         ' Settings are stored as text. Only a value that Val reads as 1 means True, and a missing
         ' entry defaults to 0.
-        completearrays = (Val(path_SharedData.Carica_Settaggi(path_devicemanagementinterface,
-                               ActualDeviceEdited, ActualPURText,
+        completearrays = (Val(SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+                               SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                                                           "ELFObjectList", "CompleteArrays", 0)) = 1)
-        ShowAllExistingItems = (Val(path_SharedData.Carica_Settaggi(path_devicemanagementinterface,
-                ActualDeviceEdited, ActualPURText,
+        ShowAllExistingItems = (Val(SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+                SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                                            "ELFObjectList", "ShowAllExistingItems", 0)) = 1)
-        showstaticvariables = (Val(path_SharedData.Carica_Settaggi(path_devicemanagementinterface,
-               ActualDeviceEdited, ActualPURText,
+        showstaticvariables = (Val(SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+               SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                                           "ELFObjectList", "StaticVariables", 0)) = 1)
-        ShowStructuredVariablesasArrays = (Val(path_SharedData.Carica_Settaggi(path_devicemanagementinterface,
-ActualDeviceEdited, ActualPURText,
+        ShowStructuredVariablesasArrays = (Val(SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                            "ELFObjectList", "StructuredVariables", 0)) = 1)
 
         ' Forced off whenever CheckDev() is False. Because the list's value is saved after the
         ' dialog, the stored setting is then written back as 0.
         If Not CheckDev() Then ShowStructuredVariablesasArrays = False
 
-        EvneZa.Carico_lingua_form(ActualLanguageCode, pathActualLanguageCode, lista, "frmListaOggettiELF", True)
+        EvneZa.Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, lista, "frmListaOggettiELF", True)
         lista.Text = GetLangItem("frmDeviceEditor", "LISTTITLE_SYMBOLS_COLLECTION", Nothing)
         lista.My_ShowAllExistingItems = ShowAllExistingItems
         lista.My_CompleteArrays = completearrays
@@ -57,26 +57,29 @@ ActualDeviceEdited, ActualPURText,
         lista.My_ShowStructuredVariablesAsArrays = ShowStructuredVariablesasArrays
 
         lista.My_MultiSelectFlag = True
+        lista.ELFSC2File = CurrentTable
+        lista.MinVarAddress = SelectedTableStartAddress
+        lista.MaxVarAddress = SelectedTableEndAddress
         lista.My_RecordsCount = 0
         ' Cleared before the dialog opens. If it is still Nothing afterwards, nothing is added.
         lista.My_Record = Nothing
         If lista.My_Dataset.Tables.Count = 0 Then lista.My_Dataset.Tables.Add("Tabella" & "0")
         lista.My_Rowfilter = ""
 
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("_isUsed", TipoCampo.Booleano))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Index", TipoCampo.NumeroIntero))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Livello", TipoCampo.Testo))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Static", TipoCampo.Booleano))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Module", TipoCampo.Testo))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Function", TipoCampo.Testo))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Name", TipoCampo.Testo))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Address", TipoCampo.Testo))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Size", TipoCampo.NumeroIntero))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("NByteSingleValue", TipoCampo.NumeroIntero))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("ELFVarType", TipoCampo.NumeroByte, 0)) 'può essere none unknown char int
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("First", TipoCampo.Booleano))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("FullName", TipoCampo.Testo))
-        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("StructuredVariables", TipoCampo.Booleano))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("_isUsed", TyDataColumn.BooleanType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Index", TyDataColumn.IntType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Livello", TyDataColumn.StringType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Static", TyDataColumn.BooleanType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Module", TyDataColumn.StringType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Function", TyDataColumn.StringType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Name", TyDataColumn.StringType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Address", TyDataColumn.StringType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("Size", TyDataColumn.IntType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("NByteSingleValue", TyDataColumn.IntType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("ELFVarType", TyDataColumn.ByteType, 0)) 'può essere none unknown char int
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("First", TyDataColumn.BooleanType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("FullName", TyDataColumn.StringType))
+        lista.My_Dataset.Tables(0).Columns.Add(AggiungiCampo("StructuredVariables", TyDataColumn.BooleanType))
 
         lista.My_ColumnNameToSort = "Address"
         ' Nine columns are shown. Index 0 holds the data column name and index 1 its header text.
@@ -121,58 +124,58 @@ ActualDeviceEdited, ActualPURText,
 
         Cursor.Current = Cursors.Default
 
-        ' Message display is switched with StdMsgEscl only while the modal list is open. The
+        ' Message display is switched with SharedVars.extern_DialogIsActive only while the modal list is open. The
         ' previous value is restored afterwards.
-        Dim b1 As Boolean = StdMsgEscl
-        StdMsgEscl = True
+        Dim b1 As Boolean = SharedVars.extern_DialogIsActive
+        SharedVars.extern_DialogIsActive = True
 
         ' The form is hidden while the list is shown modally and made visible again when it
         ' closes.
         Me.Visible = False
 
-        lista.ShowDialog(MessageParentForm)
+        lista.ShowDialog(SharedVars.CurrentForm)
 
         Me.Visible = True
 
-        StdMsgEscl = b1
+        SharedVars.extern_DialogIsActive = b1
 
         ' Options changed inside the list are saved as "1" or "0" after it closes, so they are
         ' reloaded next time.
-        path_SharedData.Salva_Settaggi(path_devicemanagementinterface,
-                               ActualDeviceEdited, ActualPURText,
+        SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+                               SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                                                           "ELFObjectList", "ShowAllExistingItems", CStr(BoolToInt01(lista.My_ShowAllExistingItems)), 0, False)
 
-        path_SharedData.Salva_Settaggi(path_devicemanagementinterface,
-               ActualDeviceEdited, ActualPURText,
+        SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+               SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                                           "ELFObjectList", "CompleteArrays", CStr(BoolToInt01(lista.My_CompleteArrays)), 0, False)
 
-        path_SharedData.Salva_Settaggi(path_devicemanagementinterface,
-               ActualDeviceEdited, ActualPURText,
+        SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+               SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                                           "ELFObjectList", "StaticVariables", CStr(BoolToInt01(lista.My_ShowStaticVariables)), 0, False)
 
-        path_SharedData.Salva_Settaggi(path_devicemanagementinterface,
-       ActualDeviceEdited, ActualPURText,
+        SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+       SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                                   "ELFObjectList", "StructuredVariables", CStr(BoolToInt01(lista.My_ShowStructuredVariablesAsArrays)), 0, False)
 
         ' Re-read after saving so that completearrays in the loop below reflects the choice made
         ' in the list dialog, not the value loaded before it opened.
-        completearrays = (Val(path_SharedData.Carica_Settaggi(path_devicemanagementinterface,
-                               ActualDeviceEdited, ActualPURText,
+        completearrays = (Val(SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+                               SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                                                           "ELFObjectList", "CompleteArrays", 0)) = 1)
-        ShowAllExistingItems = (Val(path_SharedData.Carica_Settaggi(path_devicemanagementinterface,
-                ActualDeviceEdited, ActualPURText,
+        ShowAllExistingItems = (Val(SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+                SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                                            "ELFObjectList", "ShowAllExistingItems", 0)) = 1)
-        showstaticvariables = (Val(path_SharedData.Carica_Settaggi(path_devicemanagementinterface,
-               ActualDeviceEdited, ActualPURText,
+        showstaticvariables = (Val(SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+               SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                                           "ELFObjectList", "StaticVariables", 0)) = 1)
-        ShowStructuredVariablesasArrays = (Val(path_SharedData.Carica_Settaggi(path_devicemanagementinterface,
-ActualDeviceEdited, ActualPURText,
+        ShowStructuredVariablesasArrays = (Val(SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj,
+SharedVars.MyAlterParameter, SharedVars.extern_UserName,
                            "ELFObjectList", "StructuredVariables", 0)) = 1)
 
         Dim Risposta As Boolean
 
         If lista.My_Record IsNot Nothing Then
-            Trace("aggiunta N - inizio", True)
+            CalneZa.MessageModule.WriteLog("aggiunta N - inizio", True)
 
 
             Cursor.Current = Cursors.WaitCursor
@@ -194,7 +197,7 @@ ActualDeviceEdited, ActualPURText,
 
                 Dim StructuredVariables As Boolean
 
-                If TableInTraduzione.TableName = "Channels" Then
+                If CurrentTable.TableName = "Channels" Then
 
                     ' SE PER CASO LA VARIABILE HA UNA DIMENSIONE DI PIU' DI 1 BYTE
 
@@ -210,10 +213,10 @@ ActualDeviceEdited, ActualPURText,
                         ' all map to unknownContinuousPUR.
                         Select Case CByte(lista.My_Record(i)("ELFVarType"))
 
-                            Case ElfVarTypeCodes.Character_Unknown, ElfVarTypeCodes.Integer_Unsigned_or_Signed
+                            Case TALDARIO.ELF.Sections.Dwarf_analyzer.ELFVarTypeS.UNDEFINED, TALDARIO.ELF.Sections.Dwarf_analyzer.ELFVarTypeS.UNSIGNED
                                 objectType = DirectCast(PURTypes.unknownContinuousPUR, Integer)
 
-                            Case ElfVarTypeCodes.Float
+                            Case TALDARIO.ELF.Sections.Dwarf_analyzer.ELFVarTypeS.FLOAT
                                 objectType = DirectCast(PURTypes.FloatBigEndian_integerSingleValue, Integer)
 
                             Case Else
@@ -224,7 +227,7 @@ ActualDeviceEdited, ActualPURText,
 
                 Else
 
-                    Select Case TableInTraduzione.TableName
+                    Select Case CurrentTable.TableName
                         Case "CalibrationValues"
                             objectType = DirectCast(PURTypes.unknown_STATIC_STRUCTURE_PUR, Integer)
 
@@ -277,7 +280,7 @@ ActualDeviceEdited, ActualPURText,
                     ' navigate 2 levels and include pointers.
                     Dim MaxListLevel As Integer = 2
 
-                    Select Case TableInTraduzione.TableName
+                    Select Case CurrentTable.TableName
                         Case "Channels"
                             MaxListLevel = 8
                             includepuntatore = False
@@ -287,7 +290,7 @@ ActualDeviceEdited, ActualPURText,
                         Case Else
                     End Select
 
-                    ELF_file.Naviga2(nome, includepuntatore, MaxListLevel, nirvsvsear, astring, nrv)
+                    ElfClassObject.Naviga2(nome, includepuntatore, MaxListLevel, nirvsvsear, astring, nrv)
 
                     ' Element size is recomputed only when Naviga2 filled NewName, otherwise it
                     ' stays at Size. Example: byteSize 2 with ArrayElementsCount 10 gives 20.
@@ -301,7 +304,7 @@ ActualDeviceEdited, ActualPURText,
                 ' found above and are flagged as structures. Channels and CalibrationValues never
                 ' are. With completearrays the symbol's full Size is kept.
                 If StructuredVariables And (Not completearrays) Then
-                    Select Case TableInTraduzione.TableName
+                    Select Case CurrentTable.TableName
 
                         Case "CalibrationValues", "Channels"
                             IsStructureVariable = False
@@ -318,7 +321,7 @@ ActualDeviceEdited, ActualPURText,
 
                 ' FullName fills every name argument. The return value overwrites nrOfRowsToReset
                 ' on each pass, so only the last record's result is kept.
-                nrOfRowsToReset = CaricaRecord(TableInTraduzione,
+                nrOfRowsToReset = CaricaRecord(CurrentTable,
                                                lista.My_Record(i)("FullName"),
                                                                             lista.My_Record(i)("Address"),
                                                                             lista.My_Record(i)("FullName"),
@@ -335,14 +338,14 @@ ActualDeviceEdited, ActualPURText,
 
             ' Marks the added rows as Unchanged, so later GetChanges calls do not report them as
             ' Added.
-            TableInTraduzione.AcceptChanges()
+            CurrentTable.AcceptChanges()
 
             Leggo_Dati_DaTabella(True)
 
             ' ReDim without Preserve clears both arrays and sizes them to one entry per table row.
             ' With no rows, this gives empty arrays.
-            ReDim Tx(TableInTraduzione.Rows.Count - 1)
-            ReDim CBR(TableInTraduzione.Rows.Count - 1)
+            ReDim Tx(CurrentTable.Rows.Count - 1)
+            ReDim CBR(CurrentTable.Rows.Count - 1)
 
             CurrentTableGrid.Enabled = True
             CurrentTableGrid.Visible = True
@@ -361,7 +364,7 @@ ActualDeviceEdited, ActualPURText,
             lista.Dispose()
 
             AggiornaUIDaDatabase(False)
-            Trace("aggiunta N - fine", False)
+            CalneZa.MessageModule.WriteLog("aggiunta N - fine", False)
         Else
             lista.Dispose()
 

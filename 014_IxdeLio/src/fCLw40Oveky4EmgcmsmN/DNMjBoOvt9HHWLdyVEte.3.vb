@@ -37,8 +37,8 @@ Partial Friend Class frmDeviceEditor
         ' An empty name means no file was picked.
         If ELFName = "" Then Exit Sub
 
-        AutomaticValidation = True
-        AutomaticValidationIsEnabled.Checked = AutomaticValidation
+        EnableAutomaticValidation = True
+        AutomaticValidationIsEnabled.Checked = EnableAutomaticValidation
 
         Dim DescAttuale As String = ""
         Dim ELFNameAttuale As String = ""
@@ -66,16 +66,13 @@ Partial Friend Class frmDeviceEditor
         If DescAttuale <> ELFNameAttuale Then
             ' Single quotes are doubled so names containing them stay valid inside the
             ' DataTable.Select filter. The filter matches another row (ID differs from
-            ' CurrentElfDBIndex) of the same device with ChildrenCount -1 that already uses this
+            ' extern_shared_IndiceDevice) of the same device with ChildrenCount -1 that already uses this
             ' ELF name.
-            Dim SELECTION_STRING_ELF As String = "(DeviceName = '" & Replace(DeviceNameSorgente, "'", "''") & "') AND (ELFName = '" & Replace(ELFNameAttuale, "'", "''") & "')" & " AND (ChildrenCount = -1)" & " AND (ID <> " & Trim(Str(CurrentElfDBIndex)) & ")"
-            If SharedData.DevicesDataSet.Tables("Devices").Select(SELECTION_STRING_ELF).Length > 0 Then
+            Dim SELECTION_STRING_ELF As String = "(DeviceName = '" & Replace(UCase(DeviceDataSet.DataSetName), "'", "''") & "') AND (ELFName = '" & Replace(ELFNameAttuale, "'", "''") & "')" & " AND (ChildrenCount = -1)" & " AND (ID <> " & Trim(Str(extern_shared_IndiceDevice)) & ")"
+            If SharedVars.ECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Select(SELECTION_STRING_ELF).Length > 0 Then
                 Dim args(0) As String
                 args(0) = ""
-                Call ShowMessage(WarningTitle, _
-                    ElfAlreadyInUseMessage, _
-                    DefaultMessageIcon, _
-                    MsgBoxStyle.OkOnly, 28, args)
+                Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 28, args)
                 Exit Sub
             End If
         End If
@@ -105,7 +102,7 @@ Partial Friend Class frmDeviceEditor
         'Caricamento classe elf 
         Dim ErrorString As String = ""
         Dim ErrorNumber As Long
-        Dim resultBool As Boolean = ElfClassObject.LoadElfForValidation(AutomaticValidation, [ELFName], GetSupportedFunctionsFromSampleDll(), SelectElfFile_UseCurrentName(), GetValidationStructures(False), GetElfInfo(DeviceDataSet), "", 0, ErrorString, ErrorNumber)
+        Dim resultBool As Boolean = ElfClassObject.LoadElfForValidation(EnableAutomaticValidation, [ELFName], ExcludedPrefixesList(), useIncludedAddresses.Checked, ParseIncludedAddressRanges(False), GetElfInfo(DeviceDataSet), "", 0, ErrorString, ErrorNumber)
         Dim UnitIndexAggiornato As Boolean
 
         If resultBool Then
@@ -115,11 +112,11 @@ Partial Friend Class frmDeviceEditor
             If SetActualElfFileName(ELFNameAttuale, True) Then
                 If DescAttuale <> ELFNameAttuale Then
                     DeviceDataSet.Tables("ELFData").Rows(0)("ELFName") = ELFNameAttuale
-                    Call SetCurrProjectModified(True)
+                    Call SetChangedflag(True)
                 End If
                 If DataAttuale <> DataCurrElf Then
                     DeviceDataSet.Tables("ELFData").Rows(0)("ELFDate") = DataFormattata(FileDateTime([ELFName]))
-                    Call SetCurrProjectModified(True)
+                    Call SetChangedflag(True)
                 End If
                 Call AggiornaUnitIndex(DeviceNameSorgente_UnitIndex, UnitIndexAggiornato)
 
@@ -149,29 +146,29 @@ Partial Friend Class frmDeviceEditor
                 ' block runs only when the name or date really changed.
                 If DescAttuale <> ELFNameAttuale Or DataAttuale <> DataCurrElf Then
                     '3) aggiornamento forzato descrizione su UnitInfoDataset
-                    Call SharedData.SetDtbDescription(ActiveRdmDevInterface, CurrentElfDBIndex, UnitList(DeviceNameSorgente_UnitIndex).SourceIDValue)
-                    Call SharedData.SetDtbElfEstName(ActiveRdmDevInterface, CurrentElfDBIndex, ELFNameAttuale)
+                    Call SharedVars.ECTDevicesXMLClassObj.SetDtbDescription(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice, DeviceSettingsList(DeviceKey).SourceIDValue)
+                    Call SharedVars.ECTDevicesXMLClassObj.SetDtbElfEstName(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice, ELFNameAttuale)
                     '4) aggiornamento descrizione su label apposita
-                    DescrizioneDiTabCan.Text = UnitList(DeviceNameSorgente_UnitIndex).SourceIDValue
+                    DescrizioneDiTabCan.Text = DeviceSettingsList(DeviceKey).SourceIDValue
                     '5) invia in HW tale Desc x recupero in FW
-                    Call SendSourceIDStringToDevice(UnitList(DeviceNameSorgente_UnitIndex).SourceIDValue)
-                    Call SharedData.SetDtbDescription(ActiveRdmDevInterface, CurrentElfDBIndex, UnitList(DeviceNameSorgente_UnitIndex).SourceIDValue)
+                    Call SendSourceIDStringToDevice(DeviceSettingsList(DeviceKey).SourceIDValue)
+                    Call SharedVars.ECTDevicesXMLClassObj.SetDtbDescription(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice, DeviceSettingsList(DeviceKey).SourceIDValue)
                     Dim DeviceIsEncrypted As Boolean = False
                     Dim DeviceIsEncryptedRsa As Boolean
-                    SharedData.GetDeviceIsEncrypted(CurrentElfDBIndex, DeviceIsEncrypted, DeviceIsEncryptedRsa)
+                    SharedVars.ECTDevicesXMLClassObj.GetDeviceIsEncrypted(extern_shared_IndiceDevice, DeviceIsEncrypted, DeviceIsEncryptedRsa)
 
-                    SharedData.MyWriteXML_device_DeviceFileName(MainFrmObject, ActiveRdmDevInterface, DeviceDataSet, SharedData.GetDevice_PathAndCompleteName(CurrentElfDBIndex), SharedData.GetDevice_BaseNameFromDeviceDatabaseIndex(CurrentElfDBIndex), DeviceIsEncrypted, False, False, "", False, False)
+                    SharedVars.ECTDevicesXMLClassObj.MyWriteXML_device_DeviceFileName(Me, SharedVars.MyRemotableDatabaseManagementInterfaceObj, DeviceDataSet, SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice), SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseNameFromDeviceDatabaseIndex(extern_shared_IndiceDevice), DeviceIsEncrypted, False, False, "", False, False)
 
                     '6) SQL solo x Descrizione; riassegnare SOLO x solo x Descrizione 
-                    SharedData.LoadDeviceList(MainFrmObject, ActiveRdmDevInterface, ConnectionString, IxdeLio.EditorElaborazioneTabCanModule.GetELFCodesAndPaths(), False, False, DbAbsName)
-                    'ripristino CurrentElfDBIndex(geloso!!!)
-                    For k As Integer = 0 To SharedData.DevicesDataSet.Tables("Devices").Rows.Count - 1
-                        If UCase(CStr(SharedData.DevicesDataSet.Tables("Devices").Rows(k)("DeviceName"))) = DeviceNameSorgente Then
-                            If UCase(CStr(SharedData.DevicesDataSet.Tables("Devices").Rows(k)("ELFName"))) = ELFNameAttuale Then
-                                If CInt(SharedData.DevicesDataSet.Tables("Devices").Rows(k)("ChildrenCount")) < 0 Then
-                                    'aggiorna CurrentElfDBIndex e PathNameDeviceEditor
-                                    CurrentElfDBIndex = k
-                                    PathNameDeviceEditor = SharedData.GetDevice_PathAndCompleteName(k)
+                    SharedVars.ECTDevicesXMLClassObj.LoadDeviceList(Me, SharedVars.MyRemotableDatabaseManagementInterfaceObj, ConnectionString, IxdeLio.EditorElaborazioneTabCanModule.GetELFCodesAndPaths(), False, False, DbAbsName)
+                    'ripristino extern_shared_IndiceDevice(geloso!!!)
+                    For k As Integer = 0 To SharedVars.ECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows.Count - 1
+                        If UCase(CStr(SharedVars.ECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows(k)("DeviceName"))) = UCase(DeviceDataSet.DataSetName) Then
+                            If UCase(CStr(SharedVars.ECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows(k)("ELFName"))) = ELFNameAttuale Then
+                                If CInt(SharedVars.ECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows(k)("ChildrenCount")) < 0 Then
+                                    'aggiorna extern_shared_IndiceDevice e DeviceFileName
+                                    extern_shared_IndiceDevice = k
+                                    DeviceFileName = SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(k)
                                     Exit For
                                 End If
                             End If
@@ -179,10 +176,10 @@ Partial Friend Class frmDeviceEditor
                     Next
                     ' The writes above count as saved, so the project is marked unchanged.
                     DeviceDataSet.AcceptChanges()
-                    Call SetCurrProjectModified(False)
+                    Call SetChangedflag(False)
 
                     '7) aggiornamento forzato DescToSHow
-                    Call SetTitle(ActiveRdmDevInterface, CurrentElfDBIndex)
+                    Call SetTitle(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice)
 
                     'aggiornamento Sourceid dopo cambio Label tab corrente
                     IxdeLio.EditorElaborazioneTabCanModule.DrawTabHead()
@@ -191,7 +188,7 @@ Partial Friend Class frmDeviceEditor
                     IxdeLio.EditorElaborazioneTabCanModule.DrawVirtualCheckListView()
 
                     'CHANNELS_ALL
-                    IxdeLio.EditorElaborazioneTabCanModule.DrawCheckListView()
+                    GetChannelsControl().RiempiDataGridCanali()
 
                     IxdeLio.EditorElaborazioneTabCanModule.DrawValuesCheckListView()
                 Else
@@ -227,26 +224,26 @@ Partial Friend Class frmDeviceEditor
          ) Handles BitRateKer.TextChanged
         ' TextChanged and SelectedIndexChanged run the same update, so both typing and picking
         ' from the list take effect.
-        Call AggiornaBitRateKer()
-        Call RefreshPartialForm()
+        Call UpdateKernelBitRate()
+        Call MakeSaveButtonsAvailable(False)
     End Sub
     Private Sub BitRateKer_SelectedIndexChanged( _
         ByVal [e] As System.Object, ByVal [m] As System.EventArgs _
          ) Handles BitRateKer.SelectedIndexChanged
-        Call AggiornaBitRateKer()
-        Call RefreshPartialForm()
+        Call UpdateKernelBitRate()
+        Call MakeSaveButtonsAvailable(False)
     End Sub
     Private Sub BitRateApp_TextChanged( _
         ByVal [e] As System.Object, ByVal [m] As System.EventArgs _
          ) Handles BitRateApp.TextChanged
-        Call AggiornaBitRateApp()
-        Call RefreshPartialForm()
+        Call UpdateApplicationBitRate()
+        Call MakeSaveButtonsAvailable(False)
     End Sub
     Private Sub BitRateApp_SelectedIndexChanged( _
         ByVal [e] As System.Object, ByVal [m] As System.EventArgs _
          ) Handles BitRateApp.SelectedIndexChanged
-        Call AggiornaBitRateApp()
-        Call RefreshPartialForm()
+        Call UpdateApplicationBitRate()
+        Call MakeSaveButtonsAvailable(False)
     End Sub
 
 #End Region
@@ -267,7 +264,7 @@ Partial Friend Class frmDeviceEditor
 
         ' Choosing Cancel in the save prompt aborts the close and returns False. Any other answer
         ' lets the close go ahead.
-        If DeviceDataSet.HasChanges() Or ProjectIsModified() Then
+        If DeviceDataSet.HasChanges() Or HasPendingModifications() Then
             If AskSaveProject() = MsgBoxResult.Cancel Then Return False
         End If
 
@@ -277,18 +274,18 @@ Partial Friend Class frmDeviceEditor
         UserClick = True
 
         ' Dynamic fields are written only for sub-forms that currently exist.
-        If Curvesform() IsNot Nothing Then Call Db_OperDynamicFields("Curves", Curvesform().ARRAY_ALL)
-        If MapsForm() IsNot Nothing Then Call Db_OperDynamicFields("Maps", MapsForm().ARRAY_ALL)
-        If Cuboidsform() IsNot Nothing Then Call Db_OperDynamicFields("Cuboids", Cuboidsform().ARRAY_ALL)
-        If Channelsform() IsNot Nothing Then Call Db_OperDynamicFields("Channels", Channelsform().CHANNELS_ALL)
-        If Valuesform() IsNot Nothing Then Call Db_OperDynamicFields("Values", Valuesform().VALUES_ALL)
+        If GetCalibrationCurvesControl() IsNot Nothing Then Call Db_OperDynamicFields("Curves", GetCalibrationCurvesControl().ARRAY_ALL)
+        If GetCalibrationMapsControl() IsNot Nothing Then Call Db_OperDynamicFields("Maps", GetCalibrationMapsControl().ARRAY_ALL)
+        If GetCalibrationCuboidsControl() IsNot Nothing Then Call Db_OperDynamicFields("Cuboids", GetCalibrationCuboidsControl().ARRAY_ALL)
+        If GetChannelsControl() IsNot Nothing Then Call Db_OperDynamicFields("Channels", GetChannelsControl().CHANNELS_ALL)
+        If GetCalibrationValuesControl() IsNot Nothing Then Call Db_OperDynamicFields("Values", GetCalibrationValuesControl().VALUES_ALL)
 
         Call SendDebugMessage(3, "SAVESC1" & Str(My.Computer.Clock.TickCount / 1000))
 
         '*** reset ClearAll(); rimanda AcceptChanges() e Dispose() ***
         DeviceDataSet.AcceptChanges()
         CurrProject.Dispose()
-        Call SetCurrProjectModified(False)
+        Call SetChangedflag(False)
         Call SendDebugMessage(3, "SAVESC2" & Str(My.Computer.Clock.TickCount / 1000))
 
         '***
@@ -323,7 +320,7 @@ Partial Friend Class frmDeviceEditor
         ' The flag is cleared after updating, so repeated events do not apply the same change
         ' again.
         If IxdeLio.EditorElaborazioneTabCanModule.ChannelItemChanged And Not FromHandlerNotOking Then
-            Channelsform().UpdateChannel(MainFrmObject)
+            GetChannelsControl().UpdateChannel(Me)
             IxdeLio.EditorElaborazioneTabCanModule.ChannelItemChanged = False
         End If
     End Sub
@@ -340,17 +337,17 @@ Partial Friend Class frmDeviceEditor
         Select Case DirectCast(e, System.Windows.Forms.TabControl).SelectedTab.Name
             Case "TabPageELF"
             Case "TabPageChannels"
-                Call AggiornaVistaTab(Channelsform().CHANNELS_ALL, Me)
+                Call AggiornaVistaTab(GetChannelsControl().CHANNELS_ALL, Me)
                 'grafica gruppi
-                Channelsform().ChannelsBar.PropertyControlRefresh()
+                GetChannelsControl().ChannelsBar.PropertyControlRefresh()
             Case "TabPageVirtualChannels"
-                Call AggiornaVistaTab(VirtualChannelsform().VIRTUALCHANNELS_ALL, Me)
+                Call AggiornaVistaTab(GetVirtualChannelsControl().VIRTUALCHANNELS_ALL, Me)
                 'grafica gruppi
-                VirtualChannelsform().VirtualChannelsBar.PropertyControlRefresh()
+                GetVirtualChannelsControl().VirtualChannelsBar.PropertyControlRefresh()
             Case "TabPageCalibrations"
-                Call AggiornaVistaTab(Valuesform().VALUES_ALL, Me)
+                Call AggiornaVistaTab(GetCalibrationValuesControl().VALUES_ALL, Me)
                 'grafica gruppi
-                Valuesform().ValuesBar.PropertyControlRefresh()
+                GetCalibrationValuesControl().ValuesBar.PropertyControlRefresh()
             Case "TabPageGroups"
 
             Case Else

@@ -21,7 +21,7 @@ Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 
     Public Sub ValorizzaDatiELF()
-        If KernelSelfDescrizioneMandatorio Then
+        If SharedVars.extern_CheckELFDateEnable Then
 
             ELFDateBox.Visible = True
             ToolTip1.SetToolTip(ELFDateBox, "")
@@ -35,11 +35,11 @@ Partial Friend Class frmDeviceEditor
 
         ' The description group is hidden in ELF mode because the description is derived there,
         ' not typed in.
-        GroupDesc.Visible = Not IsELFOriented
+        GroupDesc.Visible = Not DeviceSettingsList(DeviceKey).ElfOriented
 
         ConnettiDBAnnotazioni()
 
-        If Not IsELFOriented Then
+        If Not DeviceSettingsList(DeviceKey).ElfOriented Then
 
             ' Row 0 of TabCan and of ELFData must exist. Every read here uses it without a check.
             DescrizioneDiTabCan.Text = DeviceDataSet.Tables("TabCan").Rows(0).Item("Descrizione")
@@ -74,18 +74,18 @@ Partial Friend Class frmDeviceEditor
 
         Else
             'Rimozione del Tab
-            DescrizioneDiTabCan.Text = TabCanTypeList(CurrentSpecificSourceTabCanIndex).SourceIDValue
-            TitoloModificaDes(TabCanTypeList(CurrentSpecificSourceTabCanIndex).SourceIDValue)
+            DescrizioneDiTabCan.Text = DeviceSettingsList(DeviceKey).SourceIDValue
+            TitoloModificaDes(DeviceSettingsList(DeviceKey).SourceIDValue)
 
             ' The description is written and the configuration flagged as changed only when the
             ' value actually differs, so a plain refresh leaves Tabmodificato alone. Messaggio
             ' collects the name of each changed item.
-            If CStr(DeviceDataSet.Tables("TabCan").Rows(0).Item("Descrizione")) <> TabCanTypeList(CurrentSpecificSourceTabCanIndex).SourceIDValue Then
-                DeviceDataSet.Tables("TabCan").Rows(0).Item("Descrizione") = TabCanTypeList(CurrentSpecificSourceTabCanIndex).SourceIDValue
+            If CStr(DeviceDataSet.Tables("TabCan").Rows(0).Item("Descrizione")) <> DeviceSettingsList(DeviceKey).SourceIDValue Then
+                DeviceDataSet.Tables("TabCan").Rows(0).Item("Descrizione") = DeviceSettingsList(DeviceKey).SourceIDValue
 
-                MetteQuiLeProceduredaFareTabModificato(True)
-                Tabmodificato = True
-                Messaggio &= vbCrLf & "TabCan Descrizione"
+                AziendaDeviceModified(True)
+                FixedInternalNameModified = True
+                DataModification &= vbCrLf & "TabCan Descrizione"
             End If
 
 
@@ -94,7 +94,7 @@ Partial Friend Class frmDeviceEditor
             ELFValidationGroup.Visible = False
         End If
 
-        If IsELFOriented Then
+        If DeviceSettingsList(DeviceKey).ElfOriented Then
 
             Dim ELFDateVar As DateTime
 
@@ -103,7 +103,7 @@ Partial Friend Class frmDeviceEditor
             ' The date is taken from ELFData only when the kernel self-description is mandatory
             ' and the column exists. Otherwise the file's last-modified time is used and the box
             ' stays empty.
-            If KernelSelfDescrizioneMandatorio And DeviceDataSet.Tables("ELFData").Columns.Contains("ELFDate") Then
+            If SharedVars.extern_CheckELFDateEnable And DeviceDataSet.Tables("ELFData").Columns.Contains("ELFDate") Then
                 Dim _ELFDate As String = DeviceDataSet.Tables("ELFData").Rows(0).Item("ELFDate")
                 ELFDateVar = GetDateFromSwedishString(_ELFDate)
                 If _ELFDate = "" Then
@@ -131,7 +131,7 @@ Partial Friend Class frmDeviceEditor
             ' _trovato is read after this call. When it is true the date box turns red, otherwise
             ' it stays white. If no date was recovered above, ELFDateVar is still the default
             ' DateTime here.
-            If Not ELFExists(GetElfFullPath(StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName")), ELFDateVar, _trovato, KernelSelfDescrizioneMandatorio) Then
+            If Not ELFExists(GetElfFullPath(StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName")), ELFDateVar, _trovato, SharedVars.extern_CheckELFDateEnable) Then
                 ' ... let's proper set the ELFName and ELFDate TextBoxes...
                 ExclusionsGroup.Visible = False
                 InclusionsGroup.Visible = False
@@ -172,7 +172,7 @@ Partial Friend Class frmDeviceEditor
             ElfStringIDNameBox.Text = StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFIDStringName")
             Dim _errore As String = ""
             Dim _addr As UInt64 = 0
-            If GetOfflineAddressFromContent(IsELFOriented, StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFIDStringAddress"), _errore, _addr, -1) Then
+            If GetOfflineAddressFromContent(DeviceSettingsList(DeviceKey).ElfOriented, StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFIDStringAddress"), _errore, _addr, -1) Then
                 If _addr >= 0 Then
                     ElfStringIDAddress.Text = "0x" & FixedSizeAddressHex(_addr, 4)
                 End If
@@ -228,15 +228,15 @@ Partial Friend Class frmDeviceEditor
             ButtonElfOriented.Text = GetLangItem(Me.Name, "BUTTON_SWITCH_TO_ELFORIENTED", Nothing)
         End If
         'if in the devide are disabled a lot of feaures we can'r create nemonic channels
-        If IsELFOriented Then
+        If DeviceSettingsList(DeviceKey).ElfOriented Then
             GetChannelsControl().ChannelsNavigator_AddNewItem.Visible = FeatureAddNewItem
         End If
-        GetChannelsControl().ChannelsNavigator_Validazione.Visible = IsELFOriented And FeatureAddNewItem
+        GetChannelsControl().ChannelsNavigator_Validazione.Visible = DeviceSettingsList(DeviceKey).ElfOriented And FeatureAddNewItem
 
-        GetChannelsControl().ChannelsNavigator_TSSizeChecker.Visible = Not IsELFOriented
-        GetChannelsControl().ChannelsNavigator_AddNewItem.Visible = Not IsELFOriented
-        GetChannelsControl().ChannelsNavigator_CompleteWithDevice.Visible = IsELFOriented And FeatureAddNewItem
-        If Not IsELFOriented Then
+        GetChannelsControl().ChannelsNavigator_TSSizeChecker.Visible = Not DeviceSettingsList(DeviceKey).ElfOriented
+        GetChannelsControl().ChannelsNavigator_AddNewItem.Visible = Not DeviceSettingsList(DeviceKey).ElfOriented
+        GetChannelsControl().ChannelsNavigator_CompleteWithDevice.Visible = DeviceSettingsList(DeviceKey).ElfOriented And FeatureAddNewItem
+        If Not DeviceSettingsList(DeviceKey).ElfOriented Then
             ' Items 8 and 1 are shown only in ELF mode and item 2 only in non-ELF mode.
             GetChannelsControl().ChannelsBar.ChangeItem(8, Nothing, Nothing, Nothing, Nothing, False, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
             GetChannelsControl().ChannelsBar.ChangeItem(2, Nothing, Nothing, Nothing, Nothing, True, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
@@ -255,11 +255,11 @@ Partial Friend Class frmDeviceEditor
     End Sub
 
     Private Sub AutomaticValidationIsRequiredByUser_CheckedChanged(sender As Object, e As System.EventArgs) Handles AutomaticValidationIsRequiredByUser.CheckedChanged
-        ' Writes happen only while EventiAbilitati is true, so checkbox changes made with events
+        ' Writes happen only while StartupModule.ApplicationReady is true, so checkbox changes made with events
         ' disabled leave ELFData and the modified flag untouched.
-        If EventiAbilitati Then
+        If StartupModule.ApplicationReady Then
             DeviceDataSet.Tables("ELFData").Rows(0).Item("AutomaticValidation") = AutomaticValidationIsRequiredByUser.Checked
-            MetteQuiLeProceduredaFareTabModificato(True)
+            AziendaDeviceModified(True)
 
             ' After a Change of status of the ELFData, a validation is done (just doing it, since it is done only if a ChannelsNavigator.Enabled / VirtualChannelsNavigator.Enabled)
             ValidazioneAutomatica()
@@ -270,21 +270,21 @@ Partial Friend Class frmDeviceEditor
     Private Sub FromMainGlobalIndexToChannelsNavigator(sender As Object, e As System.EventArgs)
 
         ' Requires Position < Count, so an out-of-range position never reaches ValorizzaControlli.
-        If GetChannelsControl().ChannelsNavigator.Enabled And _ChannelExpandableCollection.List.Count >= _ChannelExpandableCollection.Position + 1 Then
-            ValorizzaControlli(_ChannelExpandableCollection.Position, False)
+        If GetChannelsControl().ChannelsNavigator.Enabled And GetChannelsControl().ChannelsNavigator.BindingSource.List.Count >= GetChannelsControl().ChannelsNavigator.BindingSource.Position + 1 Then
+            GetChannelsControl().VisualizzaCanale(GetChannelsControl().ChannelsNavigator.BindingSource.Position, False)
         End If
     End Sub
 
     Private Sub FromMainGlobalIndexToVirtualChannelsNavigator(sender As Object, e As System.EventArgs)
 
-        If MDIVirtualChannels.VirtualChannelsNavigator.Enabled And _VirtualChannelCollection.List.Count >= _VirtualChannelCollection.Position + 1 Then
-            ValorizzaControlliVirtuali(_VirtualChannelCollection.Position, False)
+        If GetVirtualChannelsControl().VirtualChannelsNavigator.Enabled And GetVirtualChannelsControl().VirtualChannelsNavigator.BindingSource.List.Count >= GetVirtualChannelsControl().VirtualChannelsNavigator.BindingSource.Position + 1 Then
+            ValorizzaControlliVirtuali(GetVirtualChannelsControl().VirtualChannelsNavigator.BindingSource.Position, False)
         End If
     End Sub
 
     Private Sub LSBMSB_CheckedChanged(sender As Object, e As System.EventArgs) Handles LSBMSB.CheckedChanged
         Dim QuantiSonoLeEtichettechecON As Boolean
-        If EventiAbilitati Then
+        If StartupModule.ApplicationReady Then
             ' The dialog only opens when the stored byte order differs from the checkbox.
             ' Reverting the boxes on "No" raises this event again, but the values then match, so
             ' the question is not repeated.
@@ -310,7 +310,7 @@ Partial Friend Class frmDeviceEditor
         ' A description containing "|" is rejected and the prompt is shown again. Cancelling
         ' leaves the current text unchanged.
         Do
-            _NomeND = InputBoxDialogo(LanguageMessagesFolder, LanguageMessagesFile, SharedVars.Extern_LinguaSel, 23, _words, DescrizioneDiTabCan.Text, "", escape, False)
+            _NomeND = CalneZa.FormAndControlModule.Gestione_InputBox(Me, Text, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 23, _words, DescrizioneDiTabCan.Text, "", escape, False)
             If escape = True Then
                 Exit Sub
             End If
@@ -324,9 +324,9 @@ Partial Friend Class frmDeviceEditor
         ' The Data from the GUI (graphical user interface) is redrawn 
         ' ... in order to update the .Elf 'Date' if it has changed
         ' This is done bring the tabs to an Unloaded state ...
-        CurrentContextSensitiveELF.MyElfoLetto = False
+        ElfClassObject.MyElfoLetto = False
         ' ... and the 'Data' is actually recreated/redrawn at a next Navigation to the tab 
-        CurrentContextSensitiveELF.ElfIsLoaded = False
+        ElfClassObject.ElfIsLoaded = False
 
         ValidazioneDellaElf_Just_Load_it()
 
@@ -336,26 +336,31 @@ Partial Friend Class frmDeviceEditor
         ValorizzaDatiELF()
     End Sub
 
+    ''' <summary>After a change of the ELF settings the device is validated again, when automatic validation is on.</summary>
+    Private Sub ValidazioneAutomatica()
+        If EnableAutomaticValidation Then ValidazioneDellaElf_Just_Load_it()
+    End Sub
+
     Private Sub ValidazioneDellaElf_Just_Load_it()
         ' Set unconditionally because this path is started by hand, whatever the user's
         ' automatic-validation setting is.
         EnableAutomaticValidation = True 'Forced cause it is manually forced
         Dim _ElfDate As DateTime
-        Dim _ElfFileName As String = GetSourceId_for_ProjectName_for_Versione(_ElfDate)
+        Dim _ElfFileName As String = GetELFName(_ElfDate)
 
-        If Not CurrentContextSensitiveELF Is Nothing Then
-            CurrentContextSensitiveELF.Dispose()
-            CurrentContextSensitiveELF = Nothing
+        If Not ElfClassObject Is Nothing Then
+            ElfClassObject.Dispose()
+            ElfClassObject = Nothing
         End If
         ' The previous ElfClass is disposed first, so only one instance is held in
-        ' CurrentContextSensitiveELF.
-        CurrentContextSensitiveELF = New IxdeLio.ElfClass
+        ' ElfClassObject.
+        ElfClassObject = New IxdeLio.ElfClass
         OpenElf_DialogConfirmation(_ElfFileName, False, False, "", True, True)
 
     End Sub
 
     Private Sub KernelIdBox_TextChanged(sender As Object, e As System.EventArgs) Handles KernelIdBox.TextChanged
-        If EventiAbilitati Then
+        If StartupModule.ApplicationReady Then
 
             ' Both sides go through the same parse, so only the resulting numbers are compared,
             ' not the raw text. Blue marks a value that differs from the stored one.
@@ -364,17 +369,17 @@ Partial Friend Class frmDeviceEditor
             Else
                 KernelIdBox.ForeColor = Color.Blue
             End If
-            EnablePrgKernelSave()
+            MakeSaveButtonsAvailable(False)
         End If
     End Sub
 
     Private Sub KernelIdBox_LostFocus(sender As Object, e As System.EventArgs) Handles KernelIdBox.LostFocus
-        If EventiAbilitati Then
+        If StartupModule.ApplicationReady Then
             KernelIdBox_Save()
         End If
     End Sub
     Private Sub KernelIdBox_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles KernelIdBox.KeyDown
-        If EventiAbilitati Then
+        If StartupModule.ApplicationReady Then
             If e.KeyCode = Keys.Enter Then
                 KernelIdBox_Save()
             End If
@@ -401,8 +406,8 @@ Partial Friend Class frmDeviceEditor
         ' is discarded from the box.
         KernelIdBox.BackColor = Color.White
         KernelIdBox.ForeColor = Color.Black
-        KernelIdBox.Text = TabCanTypeList(CurrentSpecificSourceTabCanIndex).KernelID
-        EnablePrgKernelSave()
+        KernelIdBox.Text = DeviceSettingsList(DeviceKey).KernelID
+        MakeSaveButtonsAvailable(False)
     End Sub
 End Class
 End Namespace

@@ -18,8 +18,8 @@ Partial Friend Class frmDeviceEditor
 
 #Region "Protocol Type handlers"
     Private Sub ProtocolTypeBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ProtocolTypeBox.TextChanged
-        ' Handlers act only while LockEvents is True. Otherwise they return at once.
-        If LockEvents = False Then Exit Sub
+        ' Handlers act only once the window has loaded (ApplicationReady). Otherwise they return at once.
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         If ValTollerante_EsaDecSeparatori(CStr(DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("PhysicalLayer"))) <> ValTollerante_EsaDecSeparatori((Me.ProtocolTypeBox.Text)) Then
             Me.ProtocolTypeBox.ForeColor = Color.Blue
@@ -38,12 +38,12 @@ Partial Friend Class frmDeviceEditor
         End Try
     End Sub
     Private Sub ProtocolTypeBox_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles ProtocolTypeBox.LostFocus
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         ProtocolTypeBox_LostFocus()
     End Sub
     Private Sub ProtocolTypeBox_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles ProtocolTypeBox.KeyDown
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         If e.KeyCode = Keys.Enter Then ProtocolTypeBox_LostFocus()
     End Sub
@@ -54,18 +54,18 @@ Partial Friend Class frmDeviceEditor
             ' never written to the dataset.
             If ProtocolTypeBox.BackColor = Color.White Then
                 DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("PhysicalLayer") = ValTollerante_EsaDecSeparatori((Me.ProtocolTypeBox.Text))
-                HKB(PrgProgrammerProject.ActualXmlEcu, LockEventsLocal)
-                MainKernelForm.UpdateXmlEcuFromDb()
+                CaricaDeviceSettings(LockEventsLocal)
+                CaricaDeviceSettings(False)
             End If
         End If
         ProtocolTypeBox.BackColor = Color.White
         ProtocolTypeBox.ForeColor = Color.Black
         ' Reloading from XmlEcu discards rejected input and shows the stored value. Setting Text
         ' raises TextChanged again, which recomputes both colours.
-        ProtocolTypeBox.Text = CStr(PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).ProtocolType)
+        ProtocolTypeBox.Text = CStr(DeviceSettingsList(DeviceKey).ProtocolType)
     End Sub
     Private Sub FrameDelayBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles FrameDelayBox.TextChanged
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         If ValTollerante_EsaDecSeparatori(CStr(DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("FrameDelay"))) <> ValTollerante_EsaDecSeparatori((Me.FrameDelayBox.Text)) Then
             Me.FrameDelayBox.ForeColor = Color.Blue
@@ -83,12 +83,12 @@ Partial Friend Class frmDeviceEditor
         End Try
     End Sub
     Private Sub FrameDelayBox_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles FrameDelayBox.LostFocus
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         FrameDelayBox_LostFocus()
     End Sub
     Private Sub FrameDelayBox_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles FrameDelayBox.KeyDown
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         If e.KeyCode = Keys.Enter Then FrameDelayBox_LostFocus()
     End Sub
@@ -97,16 +97,16 @@ Partial Friend Class frmDeviceEditor
         If ValTollerante_EsaDecSeparatori(CStr(DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("FrameDelay"))) <> ValTollerante_EsaDecSeparatori((Me.FrameDelayBox.Text)) Then
             If FrameDelayBox.BackColor = Color.White Then
                 DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("FrameDelay") = ValTollerante_EsaDecSeparatori((Me.FrameDelayBox.Text))
-                HKB(PrgProgrammerProject.ActualXmlEcu, LockEventsLocal)
-                MainKernelForm.UpdateXmlEcuFromDb()
+                CaricaDeviceSettings(LockEventsLocal)
+                CaricaDeviceSettings(False)
             End If
         End If
         FrameDelayBox.BackColor = Color.White
         FrameDelayBox.ForeColor = Color.Black
-        FrameDelayBox.Text = CStr(PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).FrameDelay)
+        FrameDelayBox.Text = CStr(DeviceSettingsList(DeviceKey).FrameDelay)
     End Sub
     Private Sub EcuInfoBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles EcuInfoBox.TextChanged
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         If CStr(DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("EcuInfo")) <> EcuInfoBox.Text Then
             EcuInfoBox.ForeColor = Color.Blue
@@ -124,12 +124,12 @@ Partial Friend Class frmDeviceEditor
         End If
     End Sub
     Private Sub EcuInfoBox_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles EcuInfoBox.LostFocus
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         EcuInfoBox_LostFocus()
     End Sub
     Private Sub EcuInfoBox_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles EcuInfoBox.KeyDown
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         If e.KeyCode = Keys.Enter Then EcuInfoBox_LostFocus()
     End Sub
@@ -139,13 +139,13 @@ Partial Friend Class frmDeviceEditor
                 DeviceDataSet.Tables("PrgProgrammerHeader").Rows(0).Item("EcuInfo") = Me.EcuInfoBox.Text
                 ' EcuInfo is also written straight into XmlEcu, while the other two fields reach
                 ' it through HKB.
-                PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).EcuInfo = Me.EcuInfoBox.Text
-                MainKernelForm.UpdateXmlEcuFromDb()
+                DeviceSettingsList(DeviceKey).EcuInfo = Me.EcuInfoBox.Text
+                CaricaDeviceSettings(False)
             End If
         End If
         EcuInfoBox.BackColor = Color.White
         EcuInfoBox.ForeColor = Color.Black
-        Me.EcuInfoBox.Text = PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).EcuInfo
+        Me.EcuInfoBox.Text = DeviceSettingsList(DeviceKey).EcuInfo
         ' The reloaded value can itself exceed 32 characters, so the length check runs again after
         ' the reload.
         ValidaEcuInfo()
@@ -154,27 +154,27 @@ Partial Friend Class frmDeviceEditor
 #End Region
 
     Private Sub AddHeaderToDataset_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles onk.Click
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         Dim LockEventsLocal As Boolean
 
         ' The same button removes the header when NewKernel is True and adds one otherwise. Both
         ' paths ask first and do nothing unless the answer is Yes.
-        If PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).NewKernel = True Then
+        If DeviceSettingsList(DeviceKey).NewKernel = True Then
             If DeviceDataSet.Tables.Contains("PrgProgrammerHeader") Then
-                If GenericMessageDialog(HeaderDialogText, HeaderDialogTitle, ApplicationContainer, vbYesNo Or vbDefaultButton2, 7, Nothing) = vbYes Then
+                If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, vbYesNo Or vbDefaultButton2, 7, Nothing) = vbYes Then
                     DeviceDataSet.Tables.Remove("PrgProgrammerHeader")
-                    HKB(PrgProgrammerProject.ActualXmlEcu, LockEventsLocal)
+                    CaricaDeviceSettings(LockEventsLocal)
                     RefreshKernelForm()
 
                     MainKernelForm.EnableAll(True)
-                    MainKernelForm.UpdateXmlEcuFromDb()
+                    CaricaDeviceSettings(False)
 
                 End If
             End If
         Else
             If Not DeviceDataSet.Tables.Contains("PrgProgrammerHeader") Then
-                If GenericMessageDialog(HeaderDialogText, HeaderDialogTitle, ApplicationContainer, vbYesNo Or vbDefaultButton2, 6, Nothing) = vbYes Then
+                If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, vbYesNo Or vbDefaultButton2, 6, Nothing) = vbYes Then
                     Dim Table As New DataTable("PrgProgrammerHeader")
                     Dim ColumnName As DataColumn
                     ColumnName = New DataColumn("PhysicalLayer", Type.GetType("System.Byte"))
@@ -211,16 +211,16 @@ Partial Friend Class frmDeviceEditor
 
                     ' KernelID is the header line's value minus 80. If ValEsa yields 81, KernelID
                     ' becomes 1. Results outside 1..255 leave the column at its default of 0.
-                    Dim KernelIdLocal As Integer = CInt(ValEsa(MainKernelForm.SkipLine(DeviceDataSet, MainKernelForm.HeaderLinePosition.KernelIdPosition)) - 80)
+                    Dim KernelIdLocal As Integer = CInt(ValEsa(CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT2)) - 80)
                     If KernelIdLocal > 0 And KernelIdLocal < 256 Then Table.Rows(0).Item("KernelID") = KernelIdLocal
                     ' The table is added only after its row is filled, so nothing sees it
                     ' half-built.
                     DeviceDataSet.Tables.Add(Table)
-                    HKB(PrgProgrammerProject.ActualXmlEcu, LockEventsLocal)
+                    CaricaDeviceSettings(LockEventsLocal)
                     RefreshKernelForm()
 
                     MainKernelForm.EnableAll(True)
-                    MainKernelForm.UpdateXmlEcuFromDb()
+                    CaricaDeviceSettings(False)
                 End If
             End If
         End If
@@ -230,7 +230,7 @@ Partial Friend Class frmDeviceEditor
     ''' selects index 0.
     ''' </summary>
     Sub RefreshKernelForm()
-        If PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).NewKernel = True Then
+        If DeviceSettingsList(DeviceKey).NewKernel = True Then
             KernelIdLabel.Visible = True
             KernelIdBox.Visible = True
             ProtocolTypeLabel.Visible = True
@@ -239,11 +239,11 @@ Partial Friend Class frmDeviceEditor
             FrameDelayBox.Visible = True
             EcuInfoBox.Visible = True
             EcuInfoLabel.Visible = True
-            KernelIdBox.Text = CStr(PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).KernelID)
+            KernelIdBox.Text = CStr(DeviceSettingsList(DeviceKey).KernelID)
             RefreshApplicationIdBox()
-            ProtocolTypeBox.Text = CStr(PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).ProtocolType)
-            FrameDelayBox.Text = CStr(PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).FrameDelay)
-            EcuInfoBox.Text = PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).EcuInfo
+            ProtocolTypeBox.Text = CStr(DeviceSettingsList(DeviceKey).ProtocolType)
+            FrameDelayBox.Text = CStr(DeviceSettingsList(DeviceKey).FrameDelay)
+            EcuInfoBox.Text = DeviceSettingsList(DeviceKey).EcuInfo
             ' The loaded description may be longer than 32 characters, so it is marked at once.
             ValidaEcuInfo()
             KernelCombo.SelectedIndex = 1
@@ -261,11 +261,11 @@ Partial Friend Class frmDeviceEditor
     End Sub
 
     Private Sub CanIDBaseToEcu_App_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
         ValidateCanIDApp(True)
-        ValidateCanIDPC(True)
-        UpdateXmlInfo()
+        TextChanged_App(True)
+        Formattazione()
     End Sub
     ''' <summary>
     ''' Marks CanIDBaseToEcu_App blue when it differs from the header line, and red when it is
@@ -278,11 +278,11 @@ Partial Friend Class frmDeviceEditor
         Dim Completo As Boolean
 
 
-        Select Case LineSelector.GetLine_App(DeviceDataSet)
+        Select Case SharedVars.ECTDevicesXMLClassObj.GetLine_App(DeviceDataSet)
 
             Case "CAN", "ETHERNET"
 
-                If ValTollerante_EsaDecSeparatori(MainKernelForm.SkipLine(PrgProgrammingDataset, MainKernelForm.HeaderLinePosition.ApplicationIdPosition)) <> ValTollerante_EsaDecSeparatori((Me.CanIDBaseToEcu_App.Text)) Then
+                If ValTollerante_EsaDecSeparatori(CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT1)) <> ValTollerante_EsaDecSeparatori((Me.CanIDBaseToEcu_App.Text)) Then
                     Me.CanIDBaseToEcu_App.ForeColor = Color.Blue
                 Else
                     Me.CanIDBaseToEcu_App.ForeColor = Color.Black
@@ -298,7 +298,7 @@ Partial Friend Class frmDeviceEditor
                         Completo = False
                     Else
                         CanID_int = CInt(ValTollerante_EsaDecSeparatori((Txt)))
-                        If PrgProgrammerProject.XmlEcu(PrgProgrammerProject.ActualXmlEcu).App_Extended_CAN_Id_Flag = True Then
+                        If DeviceSettingsList(DeviceKey).App_Extended_CAN_Id_Flag = True Then
                             EstrapolaDatiDaIdEstesoSingolo(CanID_int, ExtendedID, OwOOtgxiH42)
                             ' Extended ids are checked on the value EstrapolaDatiDaIdEstesoSingolo
                             ' puts in OwOOtgxiH42, which must not exceed 262143. The standard id
@@ -331,7 +331,7 @@ Partial Friend Class frmDeviceEditor
 
             Case "K-LINE"
 
-                If ValTollerante_EsaDecSeparatori(MainKernelForm.SkipLine(PrgProgrammingDataset, MainKernelForm.HeaderLinePosition.ApplicationIdPosition)) <> ValTollerante_EsaDecSeparatori((Me.CanIDBaseToEcu_App.Text)) Then
+                If ValTollerante_EsaDecSeparatori(CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT1)) <> ValTollerante_EsaDecSeparatori((Me.CanIDBaseToEcu_App.Text)) Then
                     Me.CanIDBaseToEcu_App.ForeColor = Color.Blue
                 Else
                     Me.CanIDBaseToEcu_App.ForeColor = Color.Black
@@ -363,18 +363,18 @@ Partial Friend Class frmDeviceEditor
         End Select
 
         ' Passing False lets a caller run several checks and update the XML info once itself.
-        If finale Then UpdateXmlInfo()
+        If finale Then Formattazione()
 
     End Sub
     Private Sub CanIDBaseToEcu_App_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
-        CanIDBaseToEcuApplicationLostFocus()
+        Showing()
     End Sub
     Private Sub CanIDBaseToEcu_App_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
-        If LockEvents = False Then Exit Sub
+        If Not StartupModule.ApplicationReady Then Exit Sub
 
-        If e.KeyCode = Keys.Enter Then CanIDBaseToEcuApplicationLostFocus()
+        If e.KeyCode = Keys.Enter Then Showing()
     End Sub
 
 

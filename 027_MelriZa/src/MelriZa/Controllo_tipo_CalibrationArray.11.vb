@@ -216,9 +216,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 AppContext.AppContext.Devices(0).ECTCommObj, _
                 AppContext.AppContext.DeviceCatalog, _
                 Me, _
-                mObjectDescriptor, _
+                tipo_oggetto_descrittore, _
                 AppContext.AppContext.LanguageData, _
-                AppContext.AppContext.UserControlDialogKey, _
+                AppContext.AppContext.CommonMenu, _
                 MelriZaCommonModule.OperatorName, _
                 MelriZaCommonModule.ThresholdLevel, _
                 mArrayContent, _
@@ -229,15 +229,15 @@ Partial Public Class Controllo_tipo_CalibrationArray
                 HeaderHeight, _
                 GetRowCount2(), _
                 GetColumnCount2(), _
-                mObjectDescriptor.Bp2Count, _
-                mObjectDescriptor.Bp1Count, _
+                tipo_oggetto_descrittore.Bp2Count, _
+                tipo_oggetto_descrittore.Bp1Count, _
                 IsRefreshing, _
                 MelriZaCommonModule.NextIndex, _
                 MelriZaCommonModule.FormStates(_currentIndex).CalibrazionePassaggio _
             )
 
             If AppContext.AppContext.GridFilterService.Grid_key_filter( _
-                AppContext.AppContext.Codici, _
+                AppContext.AppContext.MainForm, _
                 IsDirty, _
                 7, _
                 local_i, local_j, _
@@ -469,7 +469,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
             Exit Sub
         End If
 
-        AggiornaPorporzioniGrafico3d(False)
+        Chart3D_aggiorna_grafico3d(False)
 
     End Sub
 
@@ -506,25 +506,25 @@ Partial Public Class Controllo_tipo_CalibrationArray
         selectedItem = MenuStrip2d.Items("BUTTON16")
         If DSCM_Module.isSel(selectedItem) Then
             selectedItem = MenuStrip2d.Items("BUTTON16")
-            ToolbarCommands.ToolbarItemCommands.ExecuteItem(selectedItem)
+            HandleMenuButton(selectedItem.Name)
             Exit Sub
         End If
         selectedItem = MenuStrip2d.Items("BUTTON17")
         If DSCM_Module.isSel(selectedItem) Then
             selectedItem = MenuStrip2d.Items("BUTTON16")
-            ToolbarCommands.ToolbarItemCommands.ExecuteItem(selectedItem)
+            HandleMenuButton(selectedItem.Name)
             Exit Sub
         End If
         selectedItem = MenuStrip2d.Items("BUTTON18")
         If DSCM_Module.isSel(selectedItem) Then
             selectedItem = MenuStrip2d.Items("BUTTON18")
-            ToolbarCommands.ToolbarItemCommands.ExecuteItem(selectedItem)
+            HandleMenuButton(selectedItem.Name)
             Exit Sub
         End If
         selectedItem = MenuStrip2d.Items("BUTTON19")
         If DSCM_Module.isSel(selectedItem) Then
             selectedItem = MenuStrip2d.Items("BUTTON18")
-            ToolbarCommands.ToolbarItemCommands.ExecuteItem(selectedItem)
+            HandleMenuButton(selectedItem.Name)
             Exit Sub
         End If
     End Sub
@@ -621,7 +621,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
                             ChartVar_animated_2D_BP_Val = ChartVar_animated_pre_R_BP_Val
                         End If
                 End Select
-                AggiornaCursoreAnimato2D(bpindex, Dato, ReferenceChannel.MinEdit, ReferenceChannel.MaxEdit)
+                Aggiorna_grafico_working_point(bpindex, Dato, ReferenceChannel.MinEdit, ReferenceChannel.MaxEdit)
             End If
 
             ' After a good reading the "no" marker is cleared to an empty string.

@@ -80,7 +80,7 @@ Partial Module CalibrationTools
     ''' Sposta il flag relativo al sostituire il pannello tra grafico o multi grafico
     ''' </summary>
     Public Sub OnSplitterExpandedChanged(sender As System.Object, e As DevComponents.DotNetBar.ExpandedChangeEventArgs)
-        If (AppContext.AppContext.LJurShG1IXs) Then
+        If (AppContext.AppContext.FormLoaded) Then
 
             Dim sharedData As EvmeLor = AppContext.AppContext.DeviceCatalog
             Dim remoteInterface As IRemoteDeviceManagementInterface = AppContext.AppContext.RemoteDeviceManager
@@ -90,7 +90,7 @@ Partial Module CalibrationTools
             ' The state is saved as the text "1" or "0".
             sharedData.Salva_Settaggi(remoteInterface, alterDevice, deviceName, "FixedScreensExpandableSplitter", "Expanded", CStr(CInt(MathModule.BoolToInt01(e.NewExpandedValue))).Trim, False, False)
 
-            MainWindow.MainWindowModule.fWerh2Z3x9C()
+            MainWindow.MainWindowModule.LayoutTabPages()
 
         End If
     End Sub

@@ -58,7 +58,7 @@ Partial Module CalibrationTools
             ' Geometry is saved only in the normal window state, so a minimized or maximized
             ' window keeps the last stored position and size. Pixels are converted to twips: at 96
             ' DPI there are 15 twips per pixel, so a Top of 100 px is stored as "1500".
-            If MelriZaCommonModule.ItemControllers(windowIndex).IsWindowStateNormal() Then
+            If MelriZaCommonModule.ItemControllers(windowIndex).GetWindowState() = FormWindowState.Normal Then
                 d_lm.EFIDtbTableRecordSet("Top") = CStr(MelriZaCommonModule.ItemControllers(windowIndex).GetChildTop() * AppContext.AppContext.ScaleY)
                 d_lm.EFIDtbTableRecordSet("Left") = CStr(MelriZaCommonModule.ItemControllers(windowIndex).GetChildLeft() * AppContext.AppContext.ScaleX)
                 d_lm.EFIDtbTableRecordSet("Width") = CStr(MelriZaCommonModule.ItemControllers(windowIndex).GetChildWidth() * AppContext.AppContext.ScaleX)
@@ -72,7 +72,7 @@ Partial Module CalibrationTools
 
 
             Select Case MelriZaCommonModule.FormStates(windowIndex).Sottomodalita_comunicazione
-                Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CONFIGURAZIONE, MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
+                Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART, MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
                     'gestione dati associati allo strip chart
                     If d_lm.EFIDtbTableFieldExists("StripChartVisible") Then
                         ' Fields are rewritten only when the value differs, and Val compares them
@@ -140,7 +140,7 @@ Partial Module CalibrationTools
             ' The per-control table depends on the mode. Strip-chart and configuration windows use
             ' WinCfg; calibration windows use CalibrationItems.
             Select Case MelriZaCommonModule.FormStates(windowIndex).Sottomodalita_comunicazione
-                Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CONFIGURAZIONE, MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
+                Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART, MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
                     Dim gp_b As Boolean = False
                     d_lm.EFIDtbSetActiveTable("WinCfg", 0, gp_b)
                 Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE
@@ -167,7 +167,7 @@ Partial Module CalibrationTools
             ' With no updatable controls no record is added and the item table stays empty.
             If numut > 0 Then d_lm.EFIDtbTableAddRecord(numut)
             Select Case MelriZaCommonModule.FormStates(windowIndex).Sottomodalita_comunicazione
-                Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CONFIGURAZIONE, MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
+                Case MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART, MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
 
                     ' Columns that older templates lack are added before any record value is
                     ' written, so the writes below always find their field.
@@ -256,7 +256,7 @@ Partial Module CalibrationTools
                                 attuale += 1
 
                                 ' Progress shows the 1-based number of the record being written.
-                                AppContext.AppContext.WaitForm.pazienza.Value = attuale
+                                AppContext.AppContext.MainForm.pazienza.Value = attuale
                                 Dim valtipo As Int16 = ctrl.tipo
 
                                 ' This selects the record to write. attuale counts only updatable
@@ -581,7 +581,7 @@ Partial Module CalibrationTools
                             If ctrl.CtrlAggiornabile Then
                                 attuale += 1
 
-                                AppContext.AppContext.WaitForm.pazienza.Value = attuale
+                                AppContext.AppContext.MainForm.pazienza.Value = attuale
 
                                 d_lm.EFIDtbTableRecordsPointerOut = attuale
                                 ' Calibration records get no ID field; the record position alone
@@ -613,7 +613,7 @@ Partial Module CalibrationTools
 
             d_lm.Dispose()
             If windowImage IsNot Nothing Then
-                SaveWindowImage(windowImage, databasePath)
+                SaveJpegImage(windowImage, databasePath)
             End If
 
         End If

@@ -93,7 +93,7 @@ Partial Module CalibrationTools
         dadaDS.Tables("Main").Columns.Add(New DataColumn("Height", Type.GetType("System.Int32")))
         dadaDS.Tables("Main").Columns.Add(New DataColumn("Loggable", Type.GetType("System.Boolean")))
         Select Case FormStates(i_QueueindexInt).Sottomodalita_comunicazione
-            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART, DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_RTPC
+            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART, DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
 
                 ' These columns exist only in strip chart and RTPC modes. Their DefaultValue is
                 ' what any unassigned field in the Main row ends up holding.
@@ -120,7 +120,7 @@ Partial Module CalibrationTools
         l_MainDataRow("Loggable") = FormStates(i_QueueindexInt).LogEnable
         l_MainDataRow("WindowState") = FileAttribute.Normal
         Select Case FormStates(i_QueueindexInt).Sottomodalita_comunicazione
-            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART, DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_RTPC
+            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART, DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
                 ' For RTPC windows only this field is written. The single-track, interval and
                 ' dock-mode fields keep the defaults applied by NewRow: True, 8 and Fill.
                 ' StripChartDisplayMode is never assigned, so it always holds 1.
@@ -141,7 +141,7 @@ Partial Module CalibrationTools
 
         '*** PARAMETRI SPECIFICI PER TIPO CONTROLLO ***
         Select Case FormStates(i_QueueindexInt).Sottomodalita_comunicazione
-            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART, DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_RTPC 'Display
+            Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART, DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART 'Display
 
                 Dim l_tablenameSTR As String = ""
 
@@ -235,7 +235,7 @@ Partial Module CalibrationTools
 
                             ' The progress value counts only the controls exported so far, not
                             ' every cached control.
-                            AppContext.AppContext.ProgressForm.pazienza.Value = l_TrackCountInt
+                            AppContext.AppContext.MainForm.pazienza.Value = l_TrackCountInt
 
                             Dim l_ComboSelectionInt As Short = l_CtrlWinClass.tipo
 
@@ -607,7 +607,7 @@ Partial Module CalibrationTools
                         If l_CtrlWinClass.CtrlAggiornabile Then
                             l_TrackCountInt += 1
 
-                            AppContext.AppContext.ProgressForm.pazienza.Value = l_TrackCountInt
+                            AppContext.AppContext.MainForm.pazienza.Value = l_TrackCountInt
 
                             ' The calibration type code selects the table: 103 CalibrationValue,
                             ' 104 CalibrationCurve, 105 CalibrationMap.
@@ -705,7 +705,7 @@ Partial Module CalibrationTools
         ' The preview is written last, after the plain or encrypted file is already on disk.
         ' Moving this above the encryption step changes what gets encrypted.
         If Not (i_BitMap Is Nothing) Then
-            Save_Bitmap_to_XML(i_BitMap, l_XMLFilenameSTR)
+            SaveJpegImage(i_BitMap, l_XMLFilenameSTR)
         End If
     End Sub
 

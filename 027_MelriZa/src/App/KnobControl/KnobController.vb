@@ -278,7 +278,7 @@ ErrorHandler:
         End If
 
 
-        Dim ValoreBinarioIniziale As Double = ItemControllers(ctrldatacode.windowindex).GetKnobMax(ctrldatacode) - ItemControllers(ctrldatacode.windowindex).GetKnobMin(ctrldatacode)
+        Dim ValoreBinarioIniziale As Double = ItemControllers(ctrldatacode.windowindex).GetMaxLimit(ctrldatacode) - ItemControllers(ctrldatacode.windowindex).GetMinLimit(ctrldatacode)
 
         ' Slider 7 takes its value from the last stored string while communicating. "NONE" marks
         ' no value, and Val parses only the leading number.
@@ -335,7 +335,7 @@ ErrorHandler:
         Dim FFF As Long = FF
         ' The value is pushed to the control only while communicating. The read above still
         ' happens either way.
-        If IsCommunicating Then ItemControllers(ctrldatacode.windowindex).SetKnobRawValue(ctrldatacode, FFF)
+        If IsCommunicating Then ItemControllers(ctrldatacode.windowindex).SetPotValue(ctrldatacode, FFF)
 
     End Sub
 
@@ -376,7 +376,7 @@ ErrorHandler:
 
                         Dim noParams() As String = {}
                         ' Opening failed, so the user is told and the link stays down.
-                        Dim risposta As MsgBoxResult = DialogService.MessageBoxHelper.Messaggio(AppContext.AppContext.DataPath, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, vbOKOnly, 13S, noParams)
+                        Dim risposta As MsgBoxResult = DialogService.MessageBoxHelper.Messaggio(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, vbOKOnly, 13S, noParams)
                         IsConnected = False
                     End If
 
@@ -468,8 +468,8 @@ ErrorHandler:
         Dim xxx2 As Double
 
         ComputeKnobStep(b, e, xxx1, xxx2)
-        ItemControllers(b).SetKnobOrigin(e, xxx1)
-        ItemControllers(b).SetKnobStep(e, xxx2)
+        ItemControllers(b).SetPointerSnapInterval(e, xxx1)
+        ItemControllers(b).SetMinorTickInterval(e, xxx2)
     End Sub
 
 
@@ -493,7 +493,7 @@ ErrorHandler:
         'intervallo in counts
         Dim XXXnei_varlocale_in3a1 As Double = (xxxNEI_C_in3 - xxxNEI_C_in1)
 
-        ItemControllers(b).SetKnobLimits(e, xxxNEI_C_in1, xxxNEI_C_in3)
+        ItemControllers(b).SetPotRange(e, xxxNEI_C_in1, xxxNEI_C_in3)
 
         'intervallo in ingegneria
         stepSize = CInt((xxxNEI_C_in3 - xxxNEI_C_in1) / 16)
@@ -515,7 +515,7 @@ ErrorHandler:
         ' (negative), so each knob is resolved once.
         If AppContext.AppContext.Devices(0).ECTCommObj.StoElfNameValidoRigido(knob.DbMisBasePuro_get(), channelId) And knob.CorrectionTypeDaDDBReadOnly < 0 Then
 
-            If FormStates(knob.windowindex).setCurrentDtb(AppContext.AppContext.DataPath, AppContext.AppContext.DataProvider, knob.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
+            If FormStates(knob.windowindex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, knob.DbMisCompleto_get(), AppContext.AppContext.DeviceCatalog) Then
 
                 'ok: carico il record
                 Dim dtb As DataTable = FormStates(knob.windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("Channels")
@@ -725,7 +725,7 @@ ErrorHandler:
                         Exit Sub
                     End If
 
-                    If ApplicationRuntime.PollingModule.ShutdownRequested Then
+                    If MelriZaCommonModule.ShutdownRequested Then
 
                         Try
 
@@ -742,7 +742,7 @@ ErrorHandler:
                         End Try
                         ' Cleared whether or not "!" was written, so a failed write is not
                         ' retried.
-                        ApplicationRuntime.PollingModule.ShutdownRequested = False
+                        MelriZaCommonModule.ShutdownRequested = False
 
                     Else
                         If DeviceType = 2 Then
@@ -1462,7 +1462,7 @@ ErrorHandler:
 
                 If targetUser <> "" Then
                     If SendShutdownFrame() Then
-                        ApplicationRuntime.PollingModule.ShutdownRequested = False
+                        MelriZaCommonModule.ShutdownRequested = False
 
                     End If
                 End If
