@@ -64,6 +64,9 @@ Public Class DalmeTraGridTests
         Click("BUTTON09")
         Assert.Equal(New Byte() {8, 9, 10, 11, 12, 13}, Values())
         Assert.Equal("12", CStr(grid.Rows(2).Cells(2).Value))
+        ' The + key in the grid steps the selection up as the first button does.
+        GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New KeyEventArgs(Keys.Add)})
+        Assert.Equal(New Byte() {9, 9, 10, 11, 13, 13}, Values())
     End Sub
 
     <Fact>

@@ -181,6 +181,13 @@ Partial Public Class CalibC
         If e.ClickedItem.Name.StartsWith("BUTTON") Then CalibrationEditor2.CalibrationFormHelper.DispatchButtonCommand(myWindowIndex, e.ClickedItem.Name)
     End Sub
 
+    ''' <summary>The grid's keys: Enter asks the current cell's new value; + and - step the selected cells,
+    ''' Insert and Delete add and remove breakpoints, the arrows and function keys as the editor's key map says.</summary>
+    Private Sub Grid_New_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Grid_New.KeyDown
+        CalibrationEditor2.CalibrationFormHelper.HandleGridKeyDown(e.KeyCode, myWindowIndex)
+        CalibrationEditor2.CalibrationFormHelper.HandleCalibrationKey(myWindowIndex, AppState.CalibrationGlobals.Calibrations(myWindowIndex).indice_oggetto, e.KeyCode, 0)
+    End Sub
+
     Private Sub MenuStrip2d_ItemClicked(ByVal sender As Object, ByVal e As ToolStripItemClickedEventArgs) Handles MenuStrip2d.ItemClicked
         CalibrationEditor2.CalibrationFormHelper.HandleToolbarCommand(myWindowIndex, e.ClickedItem.Name)
     End Sub
