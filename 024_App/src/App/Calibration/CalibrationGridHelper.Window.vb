@@ -85,10 +85,11 @@ Partial Module CalibrationGridHelper
         Loop
     End Sub
 
-    ''' <summary>Arrow buttons of the grid follow whether the grid can be edited.</summary>
+    ''' <summary>The up/down step inputs beside the grid follow whether the grid's cells can be edited
+    ''' (the grid itself stays enabled: its cells are chosen for the commands while they are read-only).</summary>
     Public Sub UpDwnEnableDisable()
         If ActiveIndex < 0 OrElse CalibrationMenus(ActiveIndex) Is Nothing Then Exit Sub
-        CalibrationMenus(ActiveIndex).Grid_New.Enabled = Not CalibrationMenus(ActiveIndex).Grid_New.ReadOnly
+        CalibrationMenus(ActiveIndex).EditOptions.Enabled = Not CalibrationMenus(ActiveIndex).Grid_New.ReadOnly
     End Sub
 
     ''' <summary>The grid's corner header loses the title of the last object shown.</summary>
