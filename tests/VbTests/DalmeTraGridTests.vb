@@ -70,6 +70,22 @@ Public Class DalmeTraGridTests
     End Sub
 
     <Fact>
+    Public Sub TwoDChartDrawsTheMapsRowsOverItsBreakpoints()
+        DalmeTraDevice.UseCalibrationDevice()
+        OpenMap(0)
+        Click("BUTTON11")
+        Assert.False(DalmeTraStart.Part(Of SplitContainer)(window, "SplitGridE2D").Panel2Collapsed)
+        ' One line a row of the map (its breakpoints 6 and 7), over the breakpoints 3, 4, 5.
+        Dim series As Object = DalmeTraStart.Part(Of Object)(window, "StripGrafico").Charts(0).Series
+        Assert.Equal(2, series.Count)
+        Assert.Equal("7", series(1).Name)
+        Assert.Equal({3.0, 4.0, 5.0}, Enumerable.Range(0, 3).Select(Function(i) CDbl(series(1).XValues(i))))
+        Assert.Equal({11.0, 12.0, 13.0}, Enumerable.Range(0, 3).Select(Function(i) CDbl(series(1).Values(i))))
+        Click("BUTTON11")
+        Assert.True(DalmeTraStart.Part(Of SplitContainer)(window, "SplitGridE2D").Panel2Collapsed)
+    End Sub
+
+    <Fact>
     Public Sub CompareWithTheOtherWindowMarksTheDifferingCells()
         DalmeTraDevice.UseCalibrationDevice()
         OpenMap(0)

@@ -13,16 +13,14 @@ Module ChartModeManager
         Return Val(Replace(Trim(text), ",", "."))
     End Function
 
-    ''' <summary>The breakpoint value of column col (its header), or its 1-based number when the header is empty.</summary>
+    ''' <summary>The breakpoint value of column col (in the grid's row 0).</summary>
     Friend Function Bp1Value(ByVal grid As DataGridView, ByVal col As Integer) As Double
-        If Trim(grid.Columns(col).HeaderText) = "" Then Return col + 1
-        Return CellNumber(grid.Columns(col).HeaderText)
+        Return CellNumber(CStr(If(grid.Rows(0).Cells(col).Value, "")))
     End Function
 
+    ''' <summary>The breakpoint value of row row (in the grid's column 0).</summary>
     Friend Function Bp2Value(ByVal grid As DataGridView, ByVal row As Integer) As Double
-        Dim header As String = CStr(If(grid.Rows(row).HeaderCell.Value, ""))
-        If Trim(header) = "" Then Return row + 1
-        Return CellNumber(header)
+        Return CellNumber(CStr(If(grid.Rows(row).Cells(0).Value, "")))
     End Function
 
     Public Sub GeneraGrafico2d(ByVal calIndex As Integer)
@@ -31,12 +29,12 @@ Module ChartModeManager
         Dim grid As DataGridView = window.Grid_New
         Dim chart As NChart = window.StripGrafico.Charts(0)
         chart.Series.Clear()
-        For row As Integer = 0 To grid.RowCount - 1
+        For row As Integer = 1 To grid.RowCount - 1
             If Not grid.Rows(row).Visible Then Continue For
             Dim line As NLineSeries = CType(chart.Series.Add(SeriesType.Line), NLineSeries)
             line.UseXValues = True
-            line.Name = CStr(If(grid.Rows(row).HeaderCell.Value, ""))
-            For col As Integer = 0 To grid.ColumnCount - 1
+            line.Name = CStr(If(grid.Rows(row).Cells(0).Value, ""))
+            For col As Integer = 1 To grid.ColumnCount - 1
                 If Not grid.Columns(col).Visible Then Continue For
                 line.XValues.Add(Bp1Value(grid, col))
                 line.Values.Add(CellNumber(CStr(If(grid.Rows(row).Cells(col).Value, ""))))
@@ -73,9 +71,9 @@ Module ChartModeManager
         RedrawChart(calIndex)
     End Sub
 
-    ''' <summary>The 2D chart's pane is open.</summary>
+    ''' <summary>The area of the grid and its charts shows (an array is shown), so its 2D chart can be opened.</summary>
     Public Function IsChartAreaVisible(ByVal calIndex As Integer) As Boolean
-        Return CalibrationMenus(calIndex) IsNot Nothing AndAlso Calibrations(calIndex).Visualizzazione2d AndAlso Not CalibrationMenus(calIndex).SplitGridE2D.Panel2Collapsed
+        Return CalibrationMenus(calIndex) IsNot Nothing AndAlso CalibrationMenus(calIndex).SplitGridE2D.Visible
     End Function
 
     ''' <summary>One of the 2D chart's buttons (BUTTON11 to BUTTON13) is pressed.</summary>

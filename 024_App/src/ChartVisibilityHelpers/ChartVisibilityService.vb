@@ -20,10 +20,10 @@ Module ChartVisibilityService
         Dim grid As DataGridView = window.Grid_New
         Dim rows As New List(Of Integer)
         Dim cols As New List(Of Integer)
-        For row As Integer = 0 To grid.RowCount - 1
+        For row As Integer = 1 To grid.RowCount - 1
             If grid.Rows(row).Visible Then rows.Add(row)
         Next
-        For col As Integer = 0 To grid.ColumnCount - 1
+        For col As Integer = 1 To grid.ColumnCount - 1
             If grid.Columns(col).Visible Then cols.Add(col)
         Next
         Dim chart As NChart = window.Chart3d.Charts(0)
