@@ -246,7 +246,9 @@ namespace DevComponents.Tree
         public int BorderRightWidth { get; set; }
         public eCornerType CornerType { get; set; }
         public int CornerDiameter { get; set; }
-        public Font Font { get; set; }
+        private Font font;
+        /// <summary>The style's font; one that is not set is the default font of the controls.</summary>
+        public Font Font { get { return font ?? System.Windows.Forms.Control.DefaultFont; } set { font = value; } }
         public Color TextColor { get; set; }
         public eColorSchemePart TextColorSchemePart { get; set; }
         public eStyleTextAlignment TextAlignment { get; set; }

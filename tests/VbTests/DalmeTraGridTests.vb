@@ -86,6 +86,17 @@ Public Class DalmeTraGridTests
     End Sub
 
     <Fact>
+    Public Sub RelationsMapShowsTheChosenMap()
+        DalmeTraDevice.UseCalibrationDevice()
+        OpenMap(0)
+        ' The map, its content (the value and the two axes' scalings) and its one group.
+        Assert.Equal("M1", window.RootNode.Cells(0).Text)
+        Dim sections As Object = window.RootNode.Nodes
+        Assert.Equal({"Relations content", "Relations groups"}, {CStr(sections(0).Cells(1).Text), CStr(sections(1).Cells(1).Text)})
+        Assert.Equal({3, 1}, {CInt(sections(0).Nodes.Count), CInt(sections(1).Nodes.Count)})
+    End Sub
+
+    <Fact>
     Public Sub CompareWithTheOtherWindowMarksTheDifferingCells()
         DalmeTraDevice.UseCalibrationDevice()
         OpenMap(0)

@@ -220,8 +220,10 @@ Partial Public Class CalibC
         CalibrationEditor2.CalibrationFormHelper.TrySelectTreeObject(myWindowIndex)
     End Sub
 
+    ''' <summary>The object chosen in the tree shows in the grid, and its relations in the relations map.</summary>
     Public Sub ElencoGruppiEOggettiTreeDEV_SelectionChanged_Code()
         CalibrationGridHelper.OnTreeNodeSelected(myWindowIndex, False, True)
+        If AppState.CalibrationGlobals.Calibrations(myWindowIndex).indice_oggetto > 0 Then CalibrationGridHelper.RebuildRelationsTree(myWindowIndex, AppState.CalibrationGlobals.Calibrations(myWindowIndex).indice_oggetto)
     End Sub
 
     Private Sub ElencoGruppiEOggettiTreeDEV_AfterSelect(ByVal sender As Object, ByVal e As TreeViewEventArgs) Handles ElencoGruppiEOggettiTreeDEV.AfterSelect
