@@ -70,8 +70,31 @@ Public Class DalmeTraGridTests
     End Sub
 
     <Fact>
+    Public Sub EnterInTheGridSetsTheCellsValueTyped()
+        DalmeTraDevice.UseCalibrationDevice()
+        OpenMap(0)
+        Dim grid As DataGridView = DalmeTraStart.Part(Of DataGridView)(window, "Grid_New")
+        grid.CurrentCell = grid.Rows(1).Cells(3)
+        ' The value box: 20 typed, then OK.
+        Dim answer As New Timer With {.Interval = 100}
+        AddHandler answer.Tick, Sub()
+                                    For Each box As CalneZa.frmCustomInputBox In Application.OpenForms.OfType(Of CalneZa.frmCustomInputBox)().ToList()
+                                        answer.Stop()
+                                        box.Controls.Find("Testo", True)(0).Text = "20"
+                                        CType(box.Controls.Find("_comandi_0", True)(0), Button).PerformClick()
+                                    Next
+                                End Sub
+        answer.Start()
+        GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New KeyEventArgs(Keys.Enter)})
+        answer.Stop()
+        Assert.Equal(New Byte() {8, 9, 20, 11, 12, 13}, Values())
+        Click("BUTTON09")
+    End Sub
+
+    <Fact>
     Public Sub TwoDChartDrawsTheMapsRowsOverItsBreakpoints()
         DalmeTraDevice.UseCalibrationDevice()
+        window.FindForm().Show()
         OpenMap(0)
         Click("BUTTON11")
         Assert.False(DalmeTraStart.Part(Of SplitContainer)(window, "SplitGridE2D").Panel2Collapsed)
@@ -83,6 +106,7 @@ Public Class DalmeTraGridTests
         Assert.Equal({11.0, 12.0, 13.0}, Enumerable.Range(0, 3).Select(Function(i) CDbl(series(1).Values(i))))
         Click("BUTTON11")
         Assert.True(DalmeTraStart.Part(Of SplitContainer)(window, "SplitGridE2D").Panel2Collapsed)
+        window.FindForm().Hide()
     End Sub
 
     <Fact>

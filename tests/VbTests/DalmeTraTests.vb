@@ -43,9 +43,10 @@ Public Class DalmeTraStart
         For i As Integer = 0 To 3
             AppState.CalibrationGlobals.Calibrations(i) = New TalvaLor.Calibration(0, Nothing, False, CalibrationEditor.ApplicationModule.SharedData, Nothing, CalibrationEditor.ApplicationModule.CurrentAlterDevice, FileChangeNotifier.AppSettingsKeys.SettingsKey)
         Next
-        ' Two calibration windows with their tool bars, no compare (as the window module opens them).
+        ' Two calibration windows with their tool bars, each in a form as in the main window, no compare (as the window module opens them).
         For i As Integer = 0 To 1
             AppState.CalibrationGlobals.CalibrationMenus(i) = New DalmeTra.CalibC(i, Nothing)
+            Call New Form().Controls.Add(AppState.CalibrationGlobals.CalibrationMenus(i))
             AppState.CalibrationGlobals.CalibrationMenus(i).ConfiguraBarra()
             AppState.CalibrationGlobals.Calibrations(i).finestra_confronto = -1
         Next
