@@ -368,17 +368,16 @@ Partial Public Module ECTCalibrationMethods
         Dim Valore As Integer
         Dim PosVet As Integer = -1
 
-        ' Lines are split on CRLF only. An empty line yields a single empty word, which is
-        ' skipped.
-        Dim linee() = Split(My.Computer.FileSystem.ReadAllText(TabFilename), vbCrLf)
+        ' Lines are split on CR, LF and tab, the separators CalibrationASCIIFormatOrXML admits. An
+        ' empty line yields a single empty word, which is skipped.
+        Dim linee() = My.Computer.FileSystem.ReadAllText(TabFilename).Split(CChar(vbCr), CChar(vbLf), CChar(vbTab))
 
         ' predimensiono il vettore che conterrà la tabella leggermente più grande
         ReDim VETTORE(0 To CInt(FileLen(TabFilename)))
         For indriga As Integer = 0 To UBound(linee)
             ' trasformazione riga eventualmente con valori a più spazi in 1 spazio e eliminazione spazi iniziali e finali
             Dim Line As String = Trim(linee(indriga))
-            ' Collapses runs of spaces, so "1    2" becomes "1 2". Trim removes only spaces, not
-            ' tabs.
+            ' Collapses runs of spaces, so "1    2" becomes "1 2".
             Do
                 Line = Line.Replace("  ", " ")
             Loop While Line.Contains("  ")

@@ -1,11 +1,13 @@
 Imports System.IO
+Imports System.Reflection
 Imports Xunit
 
 ''' <summary>The calibration editor's test device (024), for the tests of its jobs.</summary>
 Public Module DalmeTraDevice
     ''' <summary>The template's device with one 16-byte calibration table, selected in the window: a K1
-    ''' constant at its start, then a 2 x 3 map of bytes (its 3 and 2 breakpoints, then its values).</summary>
-    Public Sub UseCalibrationDevice()
+    ''' constant at its start, then a 2 x 3 map of bytes (its 3 and 2 breakpoints, then its values), and
+    ''' with checksum a 16-bit XOR checksum in its last two bytes.</summary>
+    Public Sub UseCalibrationDevice(Optional ByVal checksum As Boolean = False)
         Dim device As New DataSet
         device.ReadXml(Path.Combine("Templates", "template.XML"))
         device.Tables("CalibrationScalings").Rows(0)("Type") = 1
@@ -18,7 +20,10 @@ Public Module DalmeTraDevice
             map.AddRange({axis & "Label=" & axis, axis & "ScalingID=IDENTITY", axis & "Format=0", axis & "Unit=-", axis & "Min=0", axis & "Max=255", axis & "MinEdit=0", axis & "MaxEdit=255", axis & "ReferenceChannel="})
         Next
         AddRow(device, "CalibrationMaps", map.Distinct().ToArray())
-        AddRow(device, "MemoryMap", "XA_AMMStartAddress=0x1000", "XA_AMMStopAddress=0x100F", "XAV_SizeValue=16", "ID=TAB", "CalibrationType=1", "Counter=0", "ToDeviceVia=0", "Editable=true", "LearnEnable=false", "MaxShutDownTime=0", "FuelLearnValueSize=0", "mSecPauseAfterACK=0", "XA_FlashStartAddress=", "Binary_Format=true", "ReadableByApplication=true")
+        If checksum Then AddRow(device, "CalibrationValues", "FactoryName=CHK", "CalibrationTypeID=MAIN", "Address=0x100E", "VarNameL0=CHK", "VarNameL1=CHK", "DescL0=CHK", "DescL1=CHK", "Type=10", "NByte=2", "NByteSingleValue=2", "Signed=false",
+               "Var_ScalingID=IDENTITY", "Var_Min=0", "Var_Max=65535", "Var_MinEdit=0", "Var_MaxEdit=65535", "Var_Format=0", "GroupID=G1", "Exportable=true", "OffsetByte=14", "OffsetBit=0", "NBit=0", "NBits=0", "SubType=1", "ASAPName=CHK")
+        AddRow(device, "MemoryMap", "XA_AMMStartAddress=0x1000", "XA_AMMStopAddress=0x100F", "XAV_SizeValue=16", "ID=TAB", "CalibrationType=1", "Counter=0", "ToDeviceVia=0", "Editable=true", "LearnEnable=false", "MaxShutDownTime=0", "FuelLearnValueSize=0", "mSecPauseAfterACK=0", "XA_FlashStartAddress=", "Binary_Format=true", "ReadableByApplication=true",
+               "SRecordStartAddress=0x1000", "SRecordMaxSize=16", "SRecordFill=0xFF", "DescL0=Table", "DescL1=Table")
         AddRow(device, "CalibrationTypes", "ID=MAIN", "Category=1", "Address=0x1000")
         AddRow(device, "Microchip", "MC_LSBMSB=true")
         ' The other kinds of calibration object, none of them in this table.
@@ -28,12 +33,15 @@ Public Module DalmeTraDevice
         Next
         Directory.CreateDirectory(Path.Combine("DEVICE", "ENGINE.DEV"))
         device.WriteXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
+        ' Devices are read through a cache keyed on the file's time to the second: each kind its own.
+        File.SetLastWriteTime(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), New Date(2026, 1, 1).AddSeconds(If(checksum, 1, 0)))
         CalibrationEditor.ApplicationModule.SharedData.LoadDeviceList(Nothing, Nothing, CalibrationEditor.ApplicationModule.CurrentAlterDevice, "TEST", False, False, False)
         ' As the window's opening leaves it: type 1 (main calibration), no notes.
         With AppState.CalibrationGlobals.Calibrations(0)
             .Device_selezionato_fullPathDeviceName = .CalibECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(0)
             .BasicCalibrationInfo.TabelType = 0
             .Requested_Calibration_Type_assignment = 1
+            .default_Calibration_Type = 1
             .Notes = ""
         End With
     End Sub
@@ -53,5 +61,34 @@ Public Module DalmeTraDevice
     Public Function Opened(ByVal file As String) As Byte()
         Assert.True(CalibrationFiles.CalibrationLoader.OpenCalibrationFile(0, "", False, Path.GetFullPath(file)))
         Return AppState.CalibrationGlobals.Calibrations(0).Tabella_array_0based.Take(AppState.CalibrationGlobals.Calibrations(0).BasicCalibrationInfo.num_bytes_tabella).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' Runs action, answering the windows it opens modally: the S-record address space with its OK,
+    ''' any other (a message) by closing it. Returns the texts of the messages.
+    ''' </summary>
+    Public Function Answered(ByVal action As Action) As List(Of String)
+        Dim texts As New List(Of String)
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms
+                                       If Not f.Modal Then Continue For
+                                       If f.Controls.ContainsKey("_comandi_0") Then
+                                           CType(f.Controls("_comandi_0"), Button).PerformClick()
+                                       Else
+                                           Dim message As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                                           texts.Add(If(message Is Nothing, f.Text, CStr(message.GetValue(f))))
+                                           f.Close()
+                                       End If
+                                       Exit For
+                                   Next
+                               End Sub
+        timer.Start()
+        Try
+            action()
+        Finally
+            timer.Dispose()
+        End Try
+        Return texts
     End Function
 End Module

@@ -34,6 +34,7 @@ Public Class DalmeTraStart
         AppState.CalibrationGlobals.LanguageCode = "L" & AppState.CalibrationGlobals.LanguageId
         ' The profile shipped in the data folder (the registry's may name another test's).
         FileChangeNotifier.AppSettingsKeys.UserName = "DEFAULT"
+        CalibrationEditor.ApplicationModule.GpsSettings = New ECTGPSettings(Environment.SpecialFolder.ApplicationData, "DalmeTra")
         CalibrationEditor.ApplicationModule.InitializeImages()
         CalibrationEditor.ApplicationModule.Carica_PermettiRampe()
         CalibrationEditor.ApplicationModule.ResetCalibrationState()
@@ -117,18 +118,26 @@ Public Class DalmeTraTests
     End Sub
 
     <Fact>
-    Public Sub CalibrationOpensFromTabAndSavesAsTabxAndBinByExtension()
-        DalmeTraDevice.UseCalibrationDevice()
-        File.WriteAllText("MAP.TAB", "   1   2   3   4   5   6   7   8" & vbCrLf & "   9  10  11  12  13  14  15  16" & vbCrLf)
-        Dim expected As Byte() = Enumerable.Range(1, 16).Select(Function(b) CByte(b)).ToArray()
+    Public Sub CalibrationOpensFromTabAndSavesAsTabxBinAndS19ByExtension()
+        ' The table's 16 bytes are all described (its last two the checksum, which matches).
+        DalmeTraDevice.UseCalibrationDevice(checksum:=True)
+        File.WriteAllText("MAP.TAB", "   1   2   3   4   5   6   7   8" & vbCrLf & "   9  10  11  12  13  14  15   0" & vbCrLf)
+        Dim expected As Byte() = {1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12, 13, 14, 15, 0}
         Assert.Equal(expected, DalmeTraDevice.Opened("MAP.TAB"))
-        Dim cancelled As Boolean
-        App.Calibration.CalibrationGridHelper.SaveCalibrationTableToFile(0, Path.GetFullPath("OUT.TABX"), False, cancelled)
-        App.Calibration.CalibrationGridHelper.SaveCalibrationTableToFile(0, Path.GetFullPath("OUT.BIN"), False, cancelled)
+        ' Each saved file, opened again through File open (with no question), holds the same table.
+        For Each saved As String In {"OUT.TABX", "OUT.BIN", "OUT.S19"}
+            Dim cancelled As Boolean
+            Assert.Equal({}, DalmeTraDevice.Answered(Sub() App.Calibration.CalibrationGridHelper.SaveCalibrationTableToFile(0, Path.GetFullPath(saved), False, cancelled)))
+            Dim reopened As Byte() = Nothing
+            Assert.Equal({}, DalmeTraDevice.Answered(Sub() reopened = DalmeTraDevice.Opened(saved)))
+            Assert.Equal(expected, reopened)
+        Next
         Dim xml As New DataSet
         xml.ReadXml("OUT.TABX")
         Assert.Equal(expected, Convert.FromBase64String(CStr(xml.Tables("CDFA").Rows(0)("Data"))))
         Assert.Equal(expected, File.ReadAllBytes("OUT.BIN"))
+        ' One S1 record of the 16 bytes at the table's address 0x1000.
+        Assert.Contains(File.ReadAllLines("OUT.S19"), Function(l) l.StartsWith("S1131000"))
     End Sub
 
     <Fact>

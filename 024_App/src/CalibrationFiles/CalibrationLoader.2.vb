@@ -25,8 +25,8 @@ Partial Module CalibrationLoader
     ''' <summary>
     ''' Fills Tabella_array_0based for calibration NumObjChiamante. When NewRead is False, the bytes
     ''' come from file_tabella, chosen by its extension. When NewRead is True, an all-zero table is
-    ''' created with the size taken from the descriptor. Returns False only on read or conversion
-    ''' errors. An unrecognised extension still returns True with a size of 0.
+    ''' created with the size taken from the descriptor. Returns False on read or conversion
+    ''' errors and for an unrecognised extension.
     ''' </summary>
     Public Function LoadCalibrationTable(ByVal NumObjChiamante As Integer, ByVal NewRead As Boolean, ByVal CalibrationDataTable As DataSet) As Boolean
         Dim MaxDeviceAddressedMemory As Integer
@@ -201,9 +201,12 @@ Partial Module CalibrationLoader
                     If UBound(CalibrationGlobals.Calibrations(NumObjChiamante).Tabella_array_0based) < i - 1 Then ReDim Preserve CalibrationGlobals.Calibrations(NumObjChiamante).Tabella_array_0based(i - 1)
                     Array.Copy(TabellaBin, CalibrationGlobals.Calibrations(NumObjChiamante).Tabella_array_0based, TabellaBin.Length)
                     numbytestabella = TabellaBin.Length
-                ' An unknown extension reads nothing, yet the sizes are set to 0 and the load
-                ' counts as done.
+                ' An unknown extension reads nothing, and the load fails as an unreadable file does.
                 Case Else
+                    MessageService.flashmsgC(MainWindow, _
+        ApplicationModule.SettingsDataSet, ApplicationModule.CalibrationDataSet, _
+        CalibrationGlobals.LanguageCode, vbCritical + vbOKOnly, 2, {})
+                    Return False
             End Select
             ' After a file load the nominal and real sizes are equal. Later code copies
             ' num_bytes_tabella_reali bytes.

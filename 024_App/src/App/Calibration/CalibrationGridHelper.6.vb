@@ -232,7 +232,7 @@ Partial Module CalibrationGridHelper
                 tb.Columns.Add(CommonModuleAC.AggiungiCampo("Data", 10, Nothing))
 
                 ro = tb.NewRow()
-                ro("DeviceName") = CalibrationGlobals.Calibrations(calIndex).Device_della_calibrazione_DeviceKey
+                ro("DeviceName") = Path.GetFileName(CalibrationGlobals.Calibrations(calIndex).Device_della_calibrazione_fullPathDeviceName)
                 ro("Descriptor") = CalibrationGlobals.Calibrations(calIndex).nome_descrittore
                 ' Notes go to UTF-8 and then Base64, so any character and any line break survive
                 ' the XML.

@@ -1,0 +1,57 @@
+Imports System.IO
+Imports Xunit
+
+' The calibration editor's (024) files: what File open refuses or reports, and the text tables it reads.
+<Collection("DalmeTra")>
+Public Class DalmeTraFileTests
+
+    Public Sub New(ByVal start As DalmeTraStart)
+    End Sub
+
+    Private Shared Function Opening(ByVal file As String, ByRef result As Boolean) As List(Of String)
+        Dim opened As Boolean
+        Dim messages As List(Of String) = DalmeTraDevice.Answered(Sub() opened = CalibrationFiles.CalibrationLoader.OpenCalibrationFile(0, "", False, Path.GetFullPath(file)))
+        result = opened
+        Return messages
+    End Function
+
+    <Fact>
+    Public Sub AnUnknownExtensionAndADamagedFileAreRefused()
+        DalmeTraDevice.UseCalibrationDevice()
+        File.WriteAllText("MAP.XYZ", "1 2 3 4" & vbCrLf)
+        File.WriteAllText("MAP.TABX", "<CDFA><DeviceName>ENGINE.XML</Devi")
+        Dim opened As Boolean = True
+        Assert.Equal({"The calibration file can't be read."}, Opening("MAP.XYZ", opened))
+        Assert.False(opened)
+        ' The damaged XML names no descriptor: asked whether to go on (closed, so it goes on), it is not read.
+        Dim messages As List(Of String) = Opening("MAP.TABX", opened)
+        Assert.Equal(2, messages.Count)
+        Assert.StartsWith("The descriptor", messages(0))
+        Assert.Equal("The calibration file can't be read.", messages(1))
+        Assert.False(opened)
+        Assert.False(AppState.CalibrationGlobals.Calibrations(0).CalibrazioneCaricata)
+    End Sub
+
+    <Fact>
+    Public Sub ATextTableReadsValuesSeparatedByLineFeedsAndTabs()
+        DalmeTraDevice.UseCalibrationDevice()
+        File.WriteAllText("MAP.TAB", "1" & vbTab & "2 3 4 5 6 7 8" & vbLf & "9 10 11 12 13 14 15 16" & vbLf)
+        Assert.Equal(Enumerable.Range(1, 16).Select(Function(b) CByte(b)).ToArray(), DalmeTraDevice.Opened("MAP.TAB"))
+    End Sub
+
+    <Fact>
+    Public Sub AChecksumThatDoesNotMatchIsReportedAndSavingWritesTheRightOne()
+        DalmeTraDevice.UseCalibrationDevice(checksum:=True)
+        ' XOR of the words 0x0201 ... 0x0E0D is 0x000F; the file holds 0.
+        File.WriteAllText("MAP.TAB", "1 2 3 4 5 6 7 8 9 10 11 12 13 14 0 0" & vbCrLf)
+        Dim opened As Boolean
+        Assert.Equal({"The checksum doesn't match."}, Opening("MAP.TAB", opened))
+        Assert.True(opened)
+        Assert.Equal("0x0 (0)", DalmeTraStart.Part(Of Control)(AppState.CalibrationGlobals.CalibrationMenus(0), "CHECKSUM_LABEL").Text)
+
+        Dim cancelled As Boolean
+        App.Calibration.CalibrationGridHelper.SaveCalibrationTableToFile(0, Path.GetFullPath("OUT.BIN"), False, cancelled)
+        Assert.Equal(New Byte() {&HF, 0}, File.ReadAllBytes("OUT.BIN").Skip(14).ToArray())
+        Assert.Equal({}, Opening("OUT.BIN", opened))
+    End Sub
+End Class
