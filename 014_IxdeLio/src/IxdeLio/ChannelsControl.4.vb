@@ -31,7 +31,7 @@ Partial Public Class ChannelsControl
         ' The dialog repeats until a file is accepted. Cancelling it returns, and a read reporting
         ' an error also returns.
         While (True)
-            If Not CalneZa.DialogModule.ApriFile(frmDeviceEditor, fileScelti, Utility.GetMultiLanguageText("OPEN_DEV_TITLE", "STANDARD_OPEN"), "", Replace(".XML", ".", ""), path, "", False) Then Return
+            If Not CalneZa.DialogModule.ApriFile(frmDeviceEditor, fileScelti, Determina_titolo_filedialog(SharedVars, "OPEN_DEV_TITLE", "STANDARD_OPEN"), "", Replace(".XML", ".", ""), path, "", False) Then Return
             ' An empty choice or the current device's own file is rejected, and the dialog opens
             ' again.
             If UCase(fileScelti(0)) = "" OrElse UCase(fileScelti(0)) = UCase(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice)) Then
@@ -414,8 +414,8 @@ Partial Public Class ChannelsControl
             ChannelsModule.RefreshAfterInsert()
 
             ChannelsModule.HoAppenaCreatoUnNuovoSetProduct()
-            DeviceStateModule.CurrentDeviceChanged()
-            DeviceStateModule.ImpostaComeModificato(DeviceModule.Using_ELF_For_Validation)
+            SetChangedflag(True)
+            SetChangedflag(True)
 
             ChannelsModule.UpdateDeviceList()
 
