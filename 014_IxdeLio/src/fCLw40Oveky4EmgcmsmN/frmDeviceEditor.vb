@@ -350,7 +350,7 @@ Partial Friend Class frmDeviceEditor
         CanIDs()
 
         Dim modifSett_memorymap As Boolean = False
-        Carica_Memory_Map(modifSett_memorymap)
+        GetMemoryControl().LeggiValoriRecordMemoryMap()
 
         ' Memory-map corrections made while loading are flagged for saving.
         If modifSett_memorymap = True Then
@@ -609,7 +609,7 @@ Partial Friend Class frmDeviceEditor
             End If
         End If
 
-        Carica_Canali(EF)
+        GetChannelsControl().RiempiDataGridCanali()
         Carica_Canali_1(EF)
         Carica_Canali_2(EF)
         Carica_Canali_Dati()
@@ -622,7 +622,7 @@ Partial Friend Class frmDeviceEditor
         WriteLog("caricamento - fine VerificaStrutturaMemoryDownload", False)
         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
         verifica_Memory_DownloadMap()
-        verifica_MemoryMap()
+        GetMemoryControl().VerificheInizialiAIndirizzi()
         WriteLog("caricamento - fine VerificaMemoryMap", False)
         VerificaTabModifFunz()
         VerificaTabDiagReset()
