@@ -21,7 +21,6 @@ Partial Public Class ArrayContainerControl
     ''' Values outside 0 to 3 match no Case below: no fields are refreshed and no type list is
     ''' filtered, but the side bar is still updated.
     ''' </summary>
-    Dim _CalibType As Byte      '0=var 1=curve 2=2Dmap 3=3Dmap
 
 
     Public Sub CambiaRecordSecco()
@@ -73,14 +72,14 @@ Partial Public Class ArrayContainerControl
                                                         Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
 
                                     Dim Type As Integer
-                                    Select Case Me._CalibType
+                                    Select Case Me._codTipo
                                         Case 0
                                             ' The type list is filtered for the new row before the
                                             ' fields are filled, so each case calls this first.
                                             AggiornaTipoInListaArray()
 
                                             Type = CType(MyNavigator.BindingSource.Current, DataRowView).Item("Type")
-                                            ArrayGlobals.popola_campi_vettore(MyNavigator, Groups)
+                                            popola_campi_vettore(MyNavigator, Groups)
                                             ' Groups is filled by the call above, so the selection
                                             ' count reflects the new record.
                                             eliminaLinkAGruppo.Enabled = (Groups.SelectedRows.Count > 0)
@@ -425,7 +424,7 @@ Partial Public Class ArrayContainerControl
                 ' together.
                 Select Case Convert.ToInt32(CType(MyNavigator.BindingSource.Current, DataRowView).Row.Item("NbyteSingleValue"))
                     Case 1
-                        Select Case Me._CalibType
+                        Select Case Me._codTipo
                             Case 0
                                 ' IDs are compared as two-character text, so the leading zero must
                                 ' be kept in every filter ("02", not "2").
@@ -445,7 +444,7 @@ Partial Public Class ArrayContainerControl
 
                         End Select
                     Case 2
-                        Select Case Me._CalibType
+                        Select Case Me._codTipo
                             Case 0
                                 TrovaTypesRowsConSelect("(Type='CalibrationObjectType') AND (ID='61')", _dsTipiVariabileArray)
                                 FillTypeLlist(_dsTipiVariabileArray)
@@ -460,7 +459,7 @@ Partial Public Class ArrayContainerControl
                                 FillTypeLlist(_dsTipiArrayHibrid)
                         End Select
                     Case Else
-                        Select Case Me._CalibType
+                        Select Case Me._codTipo
                             Case 0
                                 TrovaTypesRowsConSelect("(Type='CalibrationObjectType') AND (ID='60' OR ID='61')", _dsTipiVariabileArray)
                                 FillTypeLlist(_dsTipiVariabileArray)

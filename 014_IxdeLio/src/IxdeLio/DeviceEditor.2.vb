@@ -39,11 +39,11 @@ Partial Friend Class frmDeviceEditor
         ' therefore replaced by the stored value.
         CanIDBaseToPC_App.Text = CanbaseECTIDEFI(DeviceDataSet, CanBaseIdKind.VIRT3)
 
-        UpdateCanIdFields(True)
+        ValidateCanIDApp(True)
 
 
-        UpdateApplicationSettings(True)
-        RefreshCanSummary()
+        TextChanged_App(True)
+        Formattazione()
     End Sub
 
     Private Sub ButtonElfOriented_Click(ByVal e As Object, ByVal m As System.EventArgs) Handles ButtonElfOriented.Click
@@ -51,7 +51,7 @@ Partial Friend Class frmDeviceEditor
         Dim ac As BarForm
         Dim ad As Boolean
 
-        If IsElfOriented Then
+        If DeviceSettingsList(DeviceKey).ElfOriented Then
             s = SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseIndex(extern_shared_IndiceDevice)
 
             ' Nothing changes when the base has more than one child. The message only offers OK in
@@ -81,13 +81,13 @@ Partial Friend Class frmDeviceEditor
                     ' Handlers stay off for the whole reload, so filling the controls from the
                     ' data does not run the edit handlers. They are switched back on only after
                     ' every view is loaded.
-                    EventiAbilitati = False
+                    StartupModule.ApplicationReady = False
 
                     SetEventsEnabled(False)
 
                     ' Any parsed ELF is disposed and replaced by a fresh instance. This keeps the
                     ' old file's data out of the reload.
-                    If IsElfOriented Then
+                    If DeviceSettingsList(DeviceKey).ElfOriented Then
                         If ElfClassObject IsNot Nothing Then
                             ElfClassObject.Dispose()
                             ElfClassObject = Nothing
@@ -108,21 +108,21 @@ Partial Friend Class frmDeviceEditor
                     RefreshCalibrationList()
                     LoadTables(ac)
                     LoadIdentifiers(ac)
-                    RefreshIdentifierList()
+                    CanIDs()
                     RefreshChecksums()
-                    RefreshEcuInfo()
-                    RefreshTranslations()
-                    SetElfMode(IsElfOriented)
+                    RefreshKernelForm()
+                    UpdateTranslationGroup()
+                    SetElfMode(DeviceSettingsList(DeviceKey).ElfOriented)
                     LoadCanSettings(ac)
-                    RefreshApplicationLine()
-                    RefreshKernelLine()
-                    RefreshAddressFilters()
+                    KblOwPXr4Zo()
+                    RyHOwXPXFoq()
+                    AddressRangeCheck()
                     RefreshValidation()
                     RefreshTabs()
-                    EventiAbilitati = True
+                    StartupModule.ApplicationReady = True
 
                     SetEventsEnabled(True)
-                    RefreshTitle()
+                    SetTitle(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice)
                     ' The device file has moved to the base path, so the device list is refreshed.
                     ' The disassemble branch does not do this.
                     DeviceExplorer.RefreshDeviceList()
@@ -148,11 +148,11 @@ Partial Friend Class frmDeviceEditor
             ag.Refresh()
             IsRebuilding = True
 
-            EventiAbilitati = False
+            StartupModule.ApplicationReady = False
 
             SetEventsEnabled(False)
 
-            If IsElfOriented Then
+            If DeviceSettingsList(DeviceKey).ElfOriented Then
                 If ElfClassObject IsNot Nothing Then
                     ElfClassObject.Dispose()
                     ElfClassObject = Nothing
@@ -172,22 +172,22 @@ Partial Friend Class frmDeviceEditor
             RefreshCalibrationList()
             LoadTables(ag)
             LoadIdentifiers(ag)
-            RefreshIdentifierList()
+            CanIDs()
             RefreshChecksums()
-            RefreshEcuInfo()
-            RefreshTranslations()
+            RefreshKernelForm()
+            UpdateTranslationGroup()
 
-            SetElfMode(IsElfOriented)
+            SetElfMode(DeviceSettingsList(DeviceKey).ElfOriented)
             LoadCanSettings(ag)
-            RefreshApplicationLine()
-            RefreshKernelLine()
-            RefreshAddressFilters()
+            KblOwPXr4Zo()
+            RyHOwXPXFoq()
+            AddressRangeCheck()
             RefreshValidation()
             RefreshTabs()
-            EventiAbilitati = True
+            StartupModule.ApplicationReady = True
 
             SetEventsEnabled(True)
-            RefreshTitle()
+            SetTitle(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice)
             ag.Dispose()
 
         End If

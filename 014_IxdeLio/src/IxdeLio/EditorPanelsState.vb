@@ -50,6 +50,7 @@ End Namespace
 
 Namespace IxdeLio
 Partial Class Memory_Control
+    Private ServerOnClient As Boolean
     Private AbilitazioniInFunzioneDiExpertMode As Boolean
     Private DuranteInizializzazione As Boolean
     Private MMReadyToWork As Boolean
@@ -96,9 +97,7 @@ Partial Class frmDeviceEditor
     Private CTSP_Running As Boolean
     Private CheckStart As Boolean
     Private ControlloDatiTabPageELF As Boolean
-    Private DBEditEnabled As Boolean
     Private EnableAutomaticValidation As Boolean
-    Private EventiAbilitati As Boolean
     Friend ExpertModeActive As Boolean
     Private FeatureAddNewItem As Boolean
     Private FixedInternalNameModified As Boolean
@@ -113,7 +112,5 @@ Partial Class frmDeviceEditor
     Private NOREAD_DB, IsRebuilding, UserClick, bIgnora_LoadProject_RaiseEvent, GRUPPO_AFFERENTE_MSGBOX, FromHandlerNotOking As Boolean
     Private MustSetELFKernelFlag, MustSetKernelFlag As Boolean
     Private g_VISIBILITY_FORCED_MODE As Boolean
-    Private IsElfOriented As Boolean
-    Private UseElf As Boolean
 End Class
 End Namespace

@@ -35,11 +35,11 @@ Partial Friend Class frmDeviceEditor
 
         ' The description group is hidden in ELF mode because the description is derived there,
         ' not typed in.
-        GroupDesc.Visible = Not IsELFOriented
+        GroupDesc.Visible = Not DeviceSettingsList(DeviceKey).ElfOriented
 
         ConnettiDBAnnotazioni()
 
-        If Not IsELFOriented Then
+        If Not DeviceSettingsList(DeviceKey).ElfOriented Then
 
             ' Row 0 of TabCan and of ELFData must exist. Every read here uses it without a check.
             DescrizioneDiTabCan.Text = DeviceDataSet.Tables("TabCan").Rows(0).Item("Descrizione")
@@ -94,7 +94,7 @@ Partial Friend Class frmDeviceEditor
             ELFValidationGroup.Visible = False
         End If
 
-        If IsELFOriented Then
+        If DeviceSettingsList(DeviceKey).ElfOriented Then
 
             Dim ELFDateVar As DateTime
 
@@ -172,7 +172,7 @@ Partial Friend Class frmDeviceEditor
             ElfStringIDNameBox.Text = StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFIDStringName")
             Dim _errore As String = ""
             Dim _addr As UInt64 = 0
-            If GetOfflineAddressFromContent(IsELFOriented, StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFIDStringAddress"), _errore, _addr, -1) Then
+            If GetOfflineAddressFromContent(DeviceSettingsList(DeviceKey).ElfOriented, StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFIDStringAddress"), _errore, _addr, -1) Then
                 If _addr >= 0 Then
                     ElfStringIDAddress.Text = "0x" & FixedSizeAddressHex(_addr, 4)
                 End If
@@ -228,15 +228,15 @@ Partial Friend Class frmDeviceEditor
             ButtonElfOriented.Text = GetLangItem(Me.Name, "BUTTON_SWITCH_TO_ELFORIENTED", Nothing)
         End If
         'if in the devide are disabled a lot of feaures we can'r create nemonic channels
-        If IsELFOriented Then
+        If DeviceSettingsList(DeviceKey).ElfOriented Then
             GetChannelsControl().ChannelsNavigator_AddNewItem.Visible = FeatureAddNewItem
         End If
-        GetChannelsControl().ChannelsNavigator_Validazione.Visible = IsELFOriented And FeatureAddNewItem
+        GetChannelsControl().ChannelsNavigator_Validazione.Visible = DeviceSettingsList(DeviceKey).ElfOriented And FeatureAddNewItem
 
-        GetChannelsControl().ChannelsNavigator_TSSizeChecker.Visible = Not IsELFOriented
-        GetChannelsControl().ChannelsNavigator_AddNewItem.Visible = Not IsELFOriented
-        GetChannelsControl().ChannelsNavigator_CompleteWithDevice.Visible = IsELFOriented And FeatureAddNewItem
-        If Not IsELFOriented Then
+        GetChannelsControl().ChannelsNavigator_TSSizeChecker.Visible = Not DeviceSettingsList(DeviceKey).ElfOriented
+        GetChannelsControl().ChannelsNavigator_AddNewItem.Visible = Not DeviceSettingsList(DeviceKey).ElfOriented
+        GetChannelsControl().ChannelsNavigator_CompleteWithDevice.Visible = DeviceSettingsList(DeviceKey).ElfOriented And FeatureAddNewItem
+        If Not DeviceSettingsList(DeviceKey).ElfOriented Then
             ' Items 8 and 1 are shown only in ELF mode and item 2 only in non-ELF mode.
             GetChannelsControl().ChannelsBar.ChangeItem(8, Nothing, Nothing, Nothing, Nothing, False, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
             GetChannelsControl().ChannelsBar.ChangeItem(2, Nothing, Nothing, Nothing, Nothing, True, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
@@ -255,9 +255,9 @@ Partial Friend Class frmDeviceEditor
     End Sub
 
     Private Sub AutomaticValidationIsRequiredByUser_CheckedChanged(sender As Object, e As System.EventArgs) Handles AutomaticValidationIsRequiredByUser.CheckedChanged
-        ' Writes happen only while EventiAbilitati is true, so checkbox changes made with events
+        ' Writes happen only while StartupModule.ApplicationReady is true, so checkbox changes made with events
         ' disabled leave ELFData and the modified flag untouched.
-        If EventiAbilitati Then
+        If StartupModule.ApplicationReady Then
             DeviceDataSet.Tables("ELFData").Rows(0).Item("AutomaticValidation") = AutomaticValidationIsRequiredByUser.Checked
             AziendaDeviceModified(True)
 
@@ -270,21 +270,21 @@ Partial Friend Class frmDeviceEditor
     Private Sub FromMainGlobalIndexToChannelsNavigator(sender As Object, e As System.EventArgs)
 
         ' Requires Position < Count, so an out-of-range position never reaches ValorizzaControlli.
-        If GetChannelsControl().ChannelsNavigator.Enabled And _ChannelExpandableCollection.List.Count >= _ChannelExpandableCollection.Position + 1 Then
-            ValorizzaControlli(_ChannelExpandableCollection.Position, False)
+        If GetChannelsControl().ChannelsNavigator.Enabled And GetChannelsControl().ChannelsNavigator.BindingSource.List.Count >= GetChannelsControl().ChannelsNavigator.BindingSource.Position + 1 Then
+            GetChannelsControl().VisualizzaCanale(GetChannelsControl().ChannelsNavigator.BindingSource.Position, False)
         End If
     End Sub
 
     Private Sub FromMainGlobalIndexToVirtualChannelsNavigator(sender As Object, e As System.EventArgs)
 
-        If MDIVirtualChannels.VirtualChannelsNavigator.Enabled And _VirtualChannelCollection.List.Count >= _VirtualChannelCollection.Position + 1 Then
-            ValorizzaControlliVirtuali(_VirtualChannelCollection.Position, False)
+        If GetVirtualChannelsControl().VirtualChannelsNavigator.Enabled And GetVirtualChannelsControl().VirtualChannelsNavigator.BindingSource.List.Count >= GetVirtualChannelsControl().VirtualChannelsNavigator.BindingSource.Position + 1 Then
+            ValorizzaControlliVirtuali(GetVirtualChannelsControl().VirtualChannelsNavigator.BindingSource.Position, False)
         End If
     End Sub
 
     Private Sub LSBMSB_CheckedChanged(sender As Object, e As System.EventArgs) Handles LSBMSB.CheckedChanged
         Dim QuantiSonoLeEtichettechecON As Boolean
-        If EventiAbilitati Then
+        If StartupModule.ApplicationReady Then
             ' The dialog only opens when the stored byte order differs from the checkbox.
             ' Reverting the boxes on "No" raises this event again, but the values then match, so
             ' the question is not repeated.
@@ -310,7 +310,7 @@ Partial Friend Class frmDeviceEditor
         ' A description containing "|" is rejected and the prompt is shown again. Cancelling
         ' leaves the current text unchanged.
         Do
-            _NomeND = InputBoxDialogo(LanguageMessagesFolder, LanguageMessagesFile, SharedVars.Extern_LinguaSel, 23, _words, DescrizioneDiTabCan.Text, "", escape, False)
+            _NomeND = CalneZa.FormAndControlModule.Gestione_InputBox(Me, Text, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 23, _words, DescrizioneDiTabCan.Text, "", escape, False)
             If escape = True Then
                 Exit Sub
             End If
@@ -336,12 +336,17 @@ Partial Friend Class frmDeviceEditor
         ValorizzaDatiELF()
     End Sub
 
+    ''' <summary>After a change of the ELF settings the device is validated again, when automatic validation is on.</summary>
+    Private Sub ValidazioneAutomatica()
+        If EnableAutomaticValidation Then ValidazioneDellaElf_Just_Load_it()
+    End Sub
+
     Private Sub ValidazioneDellaElf_Just_Load_it()
         ' Set unconditionally because this path is started by hand, whatever the user's
         ' automatic-validation setting is.
         EnableAutomaticValidation = True 'Forced cause it is manually forced
         Dim _ElfDate As DateTime
-        Dim _ElfFileName As String = GetSourceId_for_ProjectName_for_Versione(_ElfDate)
+        Dim _ElfFileName As String = GetELFName(_ElfDate)
 
         If Not ElfClassObject Is Nothing Then
             ElfClassObject.Dispose()
@@ -355,7 +360,7 @@ Partial Friend Class frmDeviceEditor
     End Sub
 
     Private Sub KernelIdBox_TextChanged(sender As Object, e As System.EventArgs) Handles KernelIdBox.TextChanged
-        If EventiAbilitati Then
+        If StartupModule.ApplicationReady Then
 
             ' Both sides go through the same parse, so only the resulting numbers are compared,
             ' not the raw text. Blue marks a value that differs from the stored one.
@@ -364,17 +369,17 @@ Partial Friend Class frmDeviceEditor
             Else
                 KernelIdBox.ForeColor = Color.Blue
             End If
-            EnablePrgKernelSave()
+            MakeSaveButtonsAvailable(False)
         End If
     End Sub
 
     Private Sub KernelIdBox_LostFocus(sender As Object, e As System.EventArgs) Handles KernelIdBox.LostFocus
-        If EventiAbilitati Then
+        If StartupModule.ApplicationReady Then
             KernelIdBox_Save()
         End If
     End Sub
     Private Sub KernelIdBox_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles KernelIdBox.KeyDown
-        If EventiAbilitati Then
+        If StartupModule.ApplicationReady Then
             If e.KeyCode = Keys.Enter Then
                 KernelIdBox_Save()
             End If
@@ -402,7 +407,7 @@ Partial Friend Class frmDeviceEditor
         KernelIdBox.BackColor = Color.White
         KernelIdBox.ForeColor = Color.Black
         KernelIdBox.Text = DeviceSettingsList(DeviceKey).KernelID
-        EnablePrgKernelSave()
+        MakeSaveButtonsAvailable(False)
     End Sub
 End Class
 End Namespace

@@ -134,9 +134,13 @@ Partial Friend Class frmDeviceEditor
         Carica_Dati_init1_controlli()
         '*****************'
 
-        Main_carica_dati_init1_EFI()
+        Dim ModificationDeviceSettings As Boolean
 
-        Carica_Dati_init1_finale()
+        CaricaDeviceSettings(ModificationDeviceSettings)
+
+        If ModificationDeviceSettings Then AziendaDeviceModified(True)
+
+        RefreshKernelForm()
 
         WriteLog("caricamento - entro in form", False)
 
@@ -146,9 +150,9 @@ Partial Friend Class frmDeviceEditor
 
         '*****************************************************************'
         'inserimento di paramterri grafici'
-        AddFormToArray(Me, Name)
+        SharedVars.CurrentForm = Me
 
-        SetGraphParameters(Me)
+        Traduzione_Form_e_Settaggio_Proprietà_Generali_Form(Me, Name)
 
         ' Appended after the name check, so the title shows the corrected name.
         Text = Text & " " & DeviceDataSet.DataSetName
@@ -197,7 +201,7 @@ Partial Friend Class frmDeviceEditor
         ' True only after every loader has run.
         CheckStart = False
 
-        SettaFlagControlliABS(False)
+        SetEventsEnabled(False)
 
         PrintMemoryMap = False
         PrintMemoryMap_KERNEL1 = False
@@ -325,7 +329,7 @@ Partial Friend Class frmDeviceEditor
         Load_UnderLying_Section()
 
         ''Versione ECU e altre info'
-        Load_ELF_ECU(False)
+        ValorizzaDatiELF()
 
         ControlloMinimiMassimiCalCanali()
 
@@ -336,7 +340,7 @@ Partial Friend Class frmDeviceEditor
         Dim ModifSett As Boolean = False
         ' The line names returned in ECU_i0 and ECU_i1 drive the label and list choices below.
         ' ApplicativoBitrate and KernelBitrate are matched against the bitrate lists further down.
-        SharedVars.ECTDevicesXMLClassObj.Carica_BitRate(DeviceDataSet, ApplicativoBitrate, KernelBitrate, DeviceRowIndex, ECU_i0, ECU_i1, PcToEcuMsgID, EcuToPcMsgID, ModifSett)
+        SharedVars.ECTDevicesXMLClassObj.Carica_BitRate(DeviceDataSet, ApplicativoBitrate, KernelBitrate, New List(Of String), ECU_i0, ECU_i1, PcToEcuMsgID, EcuToPcMsgID, ModifSett)
         If ModifSett = True Then
             AziendaDeviceModified(True)
             FixedInternalNameModified = True
@@ -346,7 +350,7 @@ Partial Friend Class frmDeviceEditor
         CanIDs()
 
         Dim modifSett_memorymap As Boolean = False
-        Carica_Memory_Map(modifSett_memorymap)
+        GetMemoryControl().LeggiValoriRecordMemoryMap()
 
         ' Memory-map corrections made while loading are flagged for saving.
         If modifSett_memorymap = True Then
@@ -570,10 +574,10 @@ Partial Friend Class frmDeviceEditor
         EF.UpdateNumber(27, -1)
 
         CheckStart = False
-        SettaFlagControlliABS(False)
+        SetEventsEnabled(False)
 
         ' Any previous ElfClass is disposed before a new one replaces it.
-        If UseElf = True Then
+        If DeviceSettingsList(DeviceKey).ElfOriented = True Then
             If ElfClassObject IsNot Nothing Then
                 ElfClassObject.Dispose()
                 ElfClassObject = Nothing
@@ -596,8 +600,8 @@ Partial Friend Class frmDeviceEditor
 
         ControlloDatiTabPageELF = False
 
-        If UseElf = True Then
-            ' ControlloDatiTabPageELF becomes True only when UseElf is set and the ELF file named
+        If DeviceSettingsList(DeviceKey).ElfOriented = True Then
+            ' ControlloDatiTabPageELF becomes True only when the device is ELF-oriented and the ELF file named
             ' in row 0 of ELFData exists on disk. It alone decides whether validation can be
             ' offered below.
             If File.Exists(GetElfFullPath(StringModule.StringaNonNull(DeviceDataSet.Tables("ELFData").Rows(0), "ELFName"))) = True Then
@@ -605,7 +609,7 @@ Partial Friend Class frmDeviceEditor
             End If
         End If
 
-        Carica_Canali(EF)
+        GetChannelsControl().RiempiDataGridCanali()
         Carica_Canali_1(EF)
         Carica_Canali_2(EF)
         Carica_Canali_Dati()
@@ -618,13 +622,13 @@ Partial Friend Class frmDeviceEditor
         WriteLog("caricamento - fine VerificaStrutturaMemoryDownload", False)
         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
         verifica_Memory_DownloadMap()
-        verifica_MemoryMap()
+        GetMemoryControl().VerificheInizialiAIndirizzi()
         WriteLog("caricamento - fine VerificaMemoryMap", False)
         VerificaTabModifFunz()
         VerificaTabDiagReset()
         WriteLog("caricamento - fine VerificaStrutturaTabDiagReset", False)
         'Verifica presenza di almeno un comando nella tabella load
-        VerificaLoadTable(UseElf)
+        VerificaLoadTable(DeviceSettingsList(DeviceKey).ElfOriented)
 
         'Controllo Minimi e Massimi
         ControlloMinimiMassimi()
@@ -665,7 +669,7 @@ Partial Friend Class frmDeviceEditor
         ' is closed.
         EF.UpdateNumber(100, -1)
         CheckStart = True
-        SettaFlagControlliABS(True)
+        SetEventsEnabled(True)
 
         Cursor.Current = Cursors.Default
 
@@ -675,7 +679,7 @@ Partial Friend Class frmDeviceEditor
 
         WriteLog("caricamento - valuto validazione", False)
 
-        If UseElf = True Then
+        If DeviceSettingsList(DeviceKey).ElfOriented = True Then
             ' Message 64 names the ELF file whenever both flags are on, even if that file is
             ' missing.
             If EnableAutomaticValidation = True Then
@@ -735,7 +739,7 @@ Partial Friend Class frmDeviceEditor
                     EnableAutomaticValidation = False
                     HideMapItem()
                     ClearFSPGrid()
-                    Check_enable_dimension(UseElf)
+                    Check_enable_dimension(DeviceSettingsList(DeviceKey).ElfOriented)
                     RefreshMapItems()
                     If DeviceDataSet.HasChanges Or HasPendingModifications() Then
 
@@ -745,7 +749,7 @@ Partial Friend Class frmDeviceEditor
                 End If
 
             Else
-                ' Reached when UseElf is on but the ELF file named in ELFData does not exist.
+                ' Reached when the device is ELF-oriented but the ELF file named in ELFData does not exist.
                 ' Validation cannot run, and message 32 is shown only if the device requires
                 ' automatic validation.
                 EnableAutomaticValidation = False
@@ -758,7 +762,7 @@ Partial Friend Class frmDeviceEditor
                 'FINE inserimento tasti traduzioni'
                 HideMapItem()
                 ClearFSPGrid()
-                Check_enable_dimension(UseElf)
+                Check_enable_dimension(DeviceSettingsList(DeviceKey).ElfOriented)
                 RefreshMapItems()
                 If DeviceDataSet.HasChanges Or HasPendingModifications() Then
 
@@ -773,7 +777,7 @@ Partial Friend Class frmDeviceEditor
             AutomaticValidationIsRequiredByUser.Checked = DeviceDataSet.Tables("ELFData").Rows(0).Item("AutomaticValidation")
             AutomaticValidationIsEnabled.Checked = EnableAutomaticValidation
         Else
-            ' Without ELF use no validation runs, and save depends only on load-time corrections.
+            ' When the device is not ELF-oriented no validation runs, and save depends only on load-time corrections.
             If DeviceDataSet.HasChanges Or HasPendingModifications() Then
 
                 'abilita o meno la possibilita' di salvare il device
