@@ -117,14 +117,6 @@ Partial Public Class ChannelsControl
         If ChannelsNavigator.BindingSource IsNot Nothing Then ChannelsNavigator.BindingSource.EndEdit()
     End Sub
 
-    ''' <summary>True when a scaling has the ID given (letter case aside); id then takes its ID as written.</summary>
-    Private Function FindScalingID(ByRef id As String) As Boolean
-        For Each scalatura As DataRow In DeviceDataSet.Tables("CalibrationScalings").Rows
-            If scalatura.RowState <> DataRowState.Deleted AndAlso String.Equals(StringaNonNull(scalatura, "ID"), id, StringComparison.OrdinalIgnoreCase) Then id = StringaNonNull(scalatura, "ID") : Return True
-        Next
-        Return False
-    End Function
-
     ''' <summary>The grid and the navigator shown on the device's Channels table.</summary>
     Public Sub RiempiDataGridCanali()
         If ChannelsNavigator.BindingSource Is Nothing OrElse ChannelsNavigator.BindingSource.DataSource IsNot DeviceDataSet Then

@@ -173,5 +173,13 @@ Partial Module CommonModule
         gruppi.DataSource = collegati
     End Sub
 
+    ''' <summary>True when a scaling has the ID given (letter case aside); id then takes its ID as written.</summary>
+    Public Function FindScalingID(ByRef id As String) As Boolean
+        For Each scalatura As DataRow In DeviceDataSet.Tables("CalibrationScalings").Rows
+            If scalatura.RowState <> DataRowState.Deleted AndAlso String.Equals(StringaNonNull(scalatura, "ID"), id, StringComparison.OrdinalIgnoreCase) Then id = StringaNonNull(scalatura, "ID") : Return True
+        Next
+        Return False
+    End Function
+
 End Module
 End Namespace

@@ -308,7 +308,7 @@ Public Class VirtualChannelsControl
 
         If PERMETTI_CARICA_TABELLE_ Then
             Dim codice As String = value
-            If CHECK_if_value_exist_in_current_table_return_code(codice) Then
+            If FindScalingID(codice) Then
                 value = codice
                 Dim EditSelectRowControl As ValnoTix.EditSelectRowControl = Nothing
 
@@ -347,7 +347,7 @@ Public Class VirtualChannelsControl
         Dim INDICE_RECORD_CHE_SICURAMENTE_C_È_ As Integer = IndiceRecordCanaleVirtualeCorrenteBase0
         Select_and_Scroll_first_Row(VIRTUALCHANNELS_ALL)
 
-        EXPLORERBARBASE_GRID().Visible = False
+        VirtualChannelsBar.Visible = False
         Dim DATA_OGGI As DateTime
         Dim TESTO_DATA_AGGIORNAMENTO_SELEZIONE As String = buttobase(DATA_OGGI)
 
@@ -378,7 +378,7 @@ Public Class VirtualChannelsControl
         Carica_RIGHE_DATAGRAND_ORDINABILE(VIRTUALCHANNELS_ALL)
         CorreggiRappresentazioneVerticalScrollBarDataGridView(VIRTUALCHANNELS_ALL)
 
-        EXPLORERBARBASE_GRID().Visible = True
+        VirtualChannelsBar.Visible = True
     End Sub
 
 #Region "Toolbar"
@@ -509,7 +509,7 @@ Public Class VirtualChannelsControl
     End Sub
 
     Private Sub CanDatiScala_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
-        CanDati_CONDITIONAL_SET(CType(sender, TextBox), IndiceRecordCanaleVirtualeCorrenteBase0, "VirtualChannels")
+        CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), IndiceRecordCanaleVirtualeCorrenteBase0, "VirtualChannels")
     End Sub
 
     ''' <summary>
@@ -559,7 +559,7 @@ Public Class VirtualChannelsControl
 
     Private Sub CanDatiTextChanged(ByVal sender As Object, ByVal e As EventArgs)
 
-        If Not ApertaQualcheFinestra Then CanDati_CONDITIONAL_SET(CType(sender, TextBox), IndiceRecordCanaleVirtualeCorrenteBase0, "VirtualChannels")
+        If Not ApertaQualcheFinestra Then CommonModule1.TextBoxTextChangedHandler(CType(sender, TextBox), IndiceRecordCanaleVirtualeCorrenteBase0, "VirtualChannels")
 
     End Sub
 
