@@ -117,6 +117,11 @@ Partial Public Class ChannelsControl
         If ChannelsNavigator.BindingSource IsNot Nothing Then ChannelsNavigator.BindingSource.EndEdit()
     End Sub
 
+    ''' <summary>The grid's columns fitted to what they show.</summary>
+    Private Sub AdattaGriglia(ByVal griglia As DataGridView, ByVal pannello As Control)
+        griglia.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.DisplayedCells)
+    End Sub
+
     ''' <summary>The grid and the navigator shown on the device's Channels table.</summary>
     Public Sub RiempiDataGridCanali()
         If ChannelsNavigator.BindingSource Is Nothing OrElse ChannelsNavigator.BindingSource.DataSource IsNot DeviceDataSet Then

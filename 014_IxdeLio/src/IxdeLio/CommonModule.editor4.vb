@@ -181,5 +181,8 @@ Partial Module CommonModule
         Return False
     End Function
 
+    ''' <summary>The oscilloscope flag of the variables is offered (where the device's tables have its column).</summary>
+    Public Const COMPANY_007 As Boolean = True
+
 End Module
 End Namespace
