@@ -1,3 +1,5 @@
+Imports CalneZa.StringModule
+
 Namespace IxdeLio
 Partial Public Class TypesControl
 
@@ -42,6 +44,41 @@ Partial Public Class TypesControl
         Dim fine As Integer = nome.IndexOfAny({"["c, "."c})
         Return If(fine < 0, nome, nome.Substring(0, fine))
     End Function
+
+    ''' <summary>A descriptor added: read from a descriptor file into the device's tables (importa), or a new one under the name asked.</summary>
+    Private Sub AddDescriptor(ByVal importa As Boolean)
+        If importa Then
+            Dim files(0) As String
+            If Not CalneZa.DialogModule.ApriFile(frmDeviceEditor, files, Determina_titolo_filedialog(SharedVars, "OPEN_MIXEDDES_TITLE", "STANDARD_OPEN"), "", "DES", "") Then Exit Sub
+            If Not ECTDescriptor.ImportaDescrittore(DeviceDataSet, files(0)) Then Exit Sub
+        Else
+            Dim annullato As Boolean
+            Dim id As String = Filtered_Gestione_InputBox(SharedVars, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 4, New String() {}, "", "", annullato, False)
+            If annullato OrElse id = "" OrElse NomeErrato(id) OrElse DeviceDataSet.Tables("CalibrationTypes").Select("ID='" & id.Replace("'", "''") & "'").Length > 0 Then Exit Sub
+            Dim riga As DataRow = DeviceDataSet.Tables("CalibrationTypes").NewRow
+            riga("ID") = id
+            DeviceDataSet.Tables("CalibrationTypes").Rows.Add(riga)
+        End If
+        SetChangedflag(True)
+        If TypesNavigator.BindingSource IsNot Nothing Then TypesNavigator.BindingSource.Position = TypesNavigator.BindingSource.Count - 1
+        AggiornaHeader()
+    End Sub
+
+    ''' <summary>The current descriptor deleted, with the objects that belong to it (their CalibrationTypeID), as a rename renames them.</summary>
+    Private Sub DeleteDescriptor()
+        If TypesNavigator.BindingSource Is Nothing OrElse TypesNavigator.BindingSource.Current Is Nothing Then Exit Sub
+        Dim riga As DataRow = CType(TypesNavigator.BindingSource.Current, DataRowView).Row
+        Dim filtro As String = "CalibrationTypeID='" & Convert.ToString(riga("ID")).Replace("'", "''") & "'"
+        For Each tabella As DataTable In DeviceDataSet.Tables
+            If tabella Is riga.Table OrElse Not tabella.Columns.Contains("CalibrationTypeID") Then Continue For
+            For Each oggetto As DataRow In tabella.Select(filtro)
+                oggetto.Delete()
+            Next
+        Next
+        riga.Delete()
+        SetChangedflag(True)
+        AggiornaHeader()
+    End Sub
 
 End Class
 End Namespace

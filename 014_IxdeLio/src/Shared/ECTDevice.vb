@@ -84,6 +84,11 @@ Namespace DorroLio
         ''' (a row whose FactoryName the device already has replaces it). False when the file can't be read.
         ''' </summary>
         Public Function ImportaDescrittore(ByVal device As ECTDevice, ByVal elf As IxdeLio.ElfClass, ByVal descriptorFile As String, ByVal showMessages As Boolean) As Boolean
+            Return ImportaDescrittore(device.DeviceDataSet, descriptorFile)
+        End Function
+
+        ''' <summary>The same for the data set of a device open in the device editor.</summary>
+        Public Shared Function ImportaDescrittore(ByVal dati As DataSet, ByVal descriptorFile As String) As Boolean
             Dim descriptor As New DataSet
             Try
                 descriptor.ReadXml(descriptorFile)
@@ -92,12 +97,12 @@ Namespace DorroLio
                 Return False
             End Try
             For Each table As DataTable In descriptor.Tables
-                If Not device.DeviceDataSet.Tables.Contains(table.TableName) Then
-                    device.DeviceDataSet.Merge(table, False, MissingSchemaAction.Add)
+                If Not dati.Tables.Contains(table.TableName) Then
+                    dati.Merge(table, False, MissingSchemaAction.Add)
                     Continue For
                 End If
                 ' The values go into the device's columns of the same names, as the device types them.
-                Dim target As DataTable = device.DeviceDataSet.Tables(table.TableName)
+                Dim target As DataTable = dati.Tables(table.TableName)
                 For Each row As DataRow In table.Rows
                     If table.Columns.Contains("FactoryName") AndAlso target.Columns.Contains("FactoryName") Then
                         For Each old As DataRow In target.Select("FactoryName='" & CalneZa.StringModule.StringaNonNull(row, "FactoryName").Replace("'", "''") & "'")
