@@ -80,5 +80,17 @@ Partial Public Class TypesControl
         AggiornaHeader()
     End Sub
 
+    ''' <summary>The value written into the descriptor's column (a number column takes only a number); False when it is refused.</summary>
+    Private Function AggiornaTabella_CalibrationTypes(ByVal riga As DataRow, ByVal colonna As String, ByVal valore As String, ByVal soloVerifica As Boolean, ByVal segnala As Boolean) As Boolean
+        Dim colore As Color
+        Dim rifiutato As Boolean
+        Return InserisciValoreNelRecord(riga, colonna, valore, True, colore, rifiutato, soloVerifica, segnala)
+    End Function
+
+    ''' <summary>The descriptors' list shown again (after a rename).</summary>
+    Private Sub Tabella_WorkingIndex_Aggiorna()
+        If TypesNavigator.BindingSource IsNot Nothing Then TypesNavigator.BindingSource.ResetBindings(False)
+    End Sub
+
 End Class
 End Namespace
