@@ -124,9 +124,7 @@ Partial Public Class ChannelsControl
 
     ''' <summary>The grid and the navigator shown on the device's Channels table.</summary>
     Public Sub RiempiDataGridCanali()
-        If ChannelsNavigator.BindingSource Is Nothing OrElse ChannelsNavigator.BindingSource.DataSource IsNot DeviceDataSet Then
-            ChannelsNavigator.BindingSource = New BindingSource(DeviceDataSet, "Channels")
-        End If
+        CollegaNavigatore(ChannelsNavigator, "Channels")
         If CHANNELS_ALL.DataSource IsNot ChannelsNavigator.BindingSource Then CHANNELS_ALL.DataSource = ChannelsNavigator.BindingSource
     End Sub
 

@@ -50,6 +50,12 @@ Partial Module CommonModule
         If navigatore.BindingSource Is Nothing Then navigatore.BindingSource = New BindingSource
     End Sub
 
+    ''' <summary>A panel's navigator on table tabella of the device (unless it is on the device's data set already).</summary>
+    Public Sub CollegaNavigatore(ByVal navigatore As BindingNavigator, ByVal tabella As String)
+        If DeviceDataSet Is Nothing OrElse Not DeviceDataSet.Tables.Contains(tabella) Then Exit Sub
+        If navigatore.BindingSource Is Nothing OrElse navigatore.BindingSource.DataSource IsNot DeviceDataSet Then navigatore.BindingSource = New BindingSource(DeviceDataSet, tabella)
+    End Sub
+
     ''' <summary>
     ''' A scaling's ID made from its formula: its four numbers (a point as P, a minus as M) joined by "_", e.g. 1_0_0_1;
     ''' for a limits scaling (tipo 2) the limit type in front.

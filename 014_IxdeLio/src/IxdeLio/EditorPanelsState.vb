@@ -62,7 +62,6 @@ End Namespace
 
 Namespace IxdeLio
 Partial Class ScalingsControl
-    Private IsProjectOpen As Boolean
     Private saveContinuous As Boolean
 End Class
 End Namespace

@@ -35,7 +35,7 @@ Partial Public Class GroupsControl
     ''' <summary>The groups grid and navigator on the Groups table, its columns set for the language.</summary>
     Private Sub CaricaImpostazioniDataGrid()
         If Not DeviceDataSet.Tables.Contains("Groups") Then Exit Sub
-        If GroupsNavigator.BindingSource Is Nothing OrElse GroupsNavigator.BindingSource.DataSource IsNot DeviceDataSet Then GroupsNavigator.BindingSource = New BindingSource(DeviceDataSet, "Groups")
+        CollegaNavigatore(GroupsNavigator, "Groups")
         If GROUP_DATAGRID.DataSource IsNot GroupsNavigator.BindingSource Then GROUP_DATAGRID.DataSource = GroupsNavigator.BindingSource
         SistemaAspettoTabellaGruppi()
     End Sub

@@ -13,6 +13,22 @@ End Class
 
 Partial Public Class ScalingsControl
 
+    ''' <summary>A device is open in the editor with its scalings table.</summary>
+    Private ReadOnly Property IsProjectOpen As Boolean
+        Get
+            Return DeviceDataSet IsNot Nothing AndAlso DeviceDataSet.Tables.Contains("CalibrationScalings")
+        End Get
+    End Property
+
+    ''' <summary>The panel shown on the device's scalings: the navigator on the table, the ID label on the current scaling (its change shows the scaling).</summary>
+    Private Sub ScalingsControl_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+        If Not IsProjectOpen Then Exit Sub
+        CollegaNavigatore(ScalingsNavigator, "CalibrationScalings")
+        If SCALING_ID.DataBindings.Count = 0 Then SCALING_ID.DataBindings.Add("Text", ScalingsNavigator.BindingSource, "ID")
+        AbilitaPulsantiScaling()
+        CaricaDatiScala()
+    End Sub
+
     ''' <summary>False while the panel fills its fields from the row, so the handlers change nothing.</summary>
     Private editMode As Boolean = True
 

@@ -13,7 +13,7 @@ Partial Public Class VirtualChannelsControl
     ''' <summary>The grid and navigator shown on the device's VirtualChannels table.</summary>
     Private Sub Carica_RIGHE_DATAGRAND_ORDINABILE(ByVal griglia As DataGridView)
         If Not DeviceDataSet.Tables.Contains("VirtualChannels") Then Exit Sub
-        If VirtualChannelsNavigator.BindingSource Is Nothing OrElse VirtualChannelsNavigator.BindingSource.DataSource IsNot DeviceDataSet Then VirtualChannelsNavigator.BindingSource = New BindingSource(DeviceDataSet, "VirtualChannels")
+        CollegaNavigatore(VirtualChannelsNavigator, "VirtualChannels")
         If griglia.DataSource IsNot VirtualChannelsNavigator.BindingSource Then griglia.DataSource = VirtualChannelsNavigator.BindingSource
     End Sub
 
