@@ -284,7 +284,7 @@ Partial Friend Class frmDeviceEditor
 
         '*** reset ClearAll(); rimanda AcceptChanges() e Dispose() ***
         DeviceDataSet.AcceptChanges()
-        CurrProject.Dispose()
+        DeviceDataSet.Dispose()
         Call SetChangedflag(False)
         Call SendDebugMessage(3, "SAVESC2" & Str(My.Computer.Clock.TickCount / 1000))
 
