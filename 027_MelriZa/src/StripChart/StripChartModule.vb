@@ -512,7 +512,7 @@ Namespace StripChart
                 ' Both the refresh and the fZmrxgv2bml flag are off before WaitForPendingWorker
                 ' runs. The flag's earlier value is restored only after the chart has been rebuilt
                 ' below.
-                StripChartTimer.wuRrda0kZSe = CShort(_windowIndex)
+                App.DeviceStatus.CalibrationTools.currentActivePageNO = _windowIndex
 
                 Dim InStripChartLoggingOld As Boolean = AppContext.AppContext.fZmrxgv2bml
                 AppContext.AppContext.fZmrxgv2bml = False
@@ -526,7 +526,7 @@ Namespace StripChart
                 ' put back.
                 AppContext.AppContext.Q8PrxqlCDJL = True
 
-                My.Forms.p8orCJlyuCq().ShowDialog(My.Forms.frmMDI)
+                My.Forms.FrmStripChartProp2.ShowDialog(My.Forms.frmMDI)
 
                 AppContext.AppContext.Q8PrxqlCDJL = _modifica_ammessa
 
@@ -1284,7 +1284,7 @@ Namespace StripChart
                             Case Else
                                 If showMessages = True Then
                                     Dim messageArgs As String() = {}
-                                    Dim ris As MsgBoxResult = DialogService.MessageBoxHelper.ds6rLSUjkf5(AppContext.AppContext.MainForm, AppContext.AppContext.Eh2rxEFPYyi, AppContext.AppContext.SBFrxTS5Y8Q, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 58, messageArgs)
+                                    Dim ris As MsgBoxResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 58, messageArgs)
                                 End If
 
                                 Return False
@@ -1301,7 +1301,7 @@ Namespace StripChart
                     If showMessages = True Then
 
                         Dim messageArgs As String() = {Str(CType(12, Byte))}
-                        Dim ris As MsgBoxResult = DialogService.MessageBoxHelper.ds6rLSUjkf5(AppContext.AppContext.MainForm, AppContext.AppContext.Eh2rxEFPYyi, AppContext.AppContext.SBFrxTS5Y8Q, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 59, messageArgs)
+                        Dim ris As MsgBoxResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 59, messageArgs)
 
                     End If
 
@@ -2103,6 +2103,17 @@ Namespace StripChart
 
             End Sub
 
+            ''' <summary>The time axis shows the last interval of the window up to elapsedSeconds since the strip charts started.</summary>
+            Public Sub UpdateTimeAxis(ByVal elapsedSeconds As Double)
+                Dim interval As Double = MelriZaCommonModule.FormStates(_windowIndex).ChartSecondInterval
+                ChartControl.Charts(0).Axis(StandardAxis.PrimaryX).View = New NRangeAxisView(New NRange1DD(elapsedSeconds - interval, elapsedSeconds), True, True)
+            End Sub
+
+            ''' <summary>Legend mode 0 shows the chart without its legend; any other mode shows it.</summary>
+            Public Sub SetLegendMode(ByVal mode As Integer)
+                If _legend IsNot Nothing Then _legend.Visible = (mode <> 0)
+            End Sub
+
             Public Sub EmptyHook()
 
             End Sub
@@ -2215,7 +2226,7 @@ Namespace StripChart
 
                 CreateChart()
 
-                _windowIndex = _owner.MberTFIBB8a
+                _windowIndex = _owner.FormIndex
 
                 _channelBounds = New ChannelBounds(12) {}
 
@@ -2384,7 +2395,7 @@ Namespace StripChart
                 ' Obtain the value model coordinate
                 Dim modelValue As New NVector3DF()
 
-                modelValue = _chart.Axis(StandardAxis.PrimaryX).TransformScaleToModel(CDbl(value1))
+                modelValue.X = CSng(_chart.Axis(StandardAxis.PrimaryX).TransformScaleToModel(False, CDbl(value1)))
 
                 ' Transform the value model coordinate to a client coordinate.
                 Dim clientPoint As New NVector3DF()
@@ -2863,7 +2874,7 @@ Namespace StripChart
                         .Text = Stringa
                         .MarkShape = LegendMarkShape.Rectangle
                         .MarkFillStyle = New NColorFillStyle(ColorFromInt)
-                        .TextStyle.FontStyle = New NFontStyle(AppContext.AppContext.hkprSChWqov.Font.FontFamily.Name, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
+                        .TextStyle.FontStyle = New NFontStyle(AppContext.AppContext.MainForm.Font.FontFamily.Name, GetCustomFontSize(MelriZaCommonModule.ZoomFactor))
 
                     End With
 

@@ -246,11 +246,11 @@ Partial Friend Class DisplayController
 
     Private Function TryCapture(ByVal target As Control, ByRef image As Bitmap) As Boolean
         Dim result As Boolean
-        ' A capture is attempted only when Timeout equals 1. Otherwise, or on any exception, the
+        ' A capture is attempted only when page previews are on (DisplayPreviewEnable 1). Otherwise, or on any exception, the
         ' result is False and image is left to the callee.
-        If App.DeviceStatus.CalibrationTools.Timeout = 1 Then
+        If MelriZaCommonModule.DisplayPreviewEnable = 1 Then
             Try
-                result = App.DeviceStatus.CalibrationTools.CaptureControlToBitmap(target, image, App.DeviceStatus.CalibrationTools.Counter)
+                result = App.DeviceStatus.CalibrationTools.CaptureControlToBitmap(target, image, MelriZaCommonModule.DisplayPreviewImageMaxSize)
             Catch ex As Exception
                 CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message)
                 result = False
@@ -281,7 +281,7 @@ Partial Friend Class DisplayController
         ' Scrolling moves controls, so the control order is rebuilt and the active control and
         ' pending selection are dropped before the selection is redrawn.
         RebuildControlOrder(True)
-        Editing.FormController.ActiveControl = Nothing
+        FormController.ActiveControl = Nothing
         PendingItems.Clear()
         RefreshSelection(3, False)
     End Sub
@@ -390,7 +390,7 @@ Partial Friend Class DisplayController
 
     Private Sub ReportErrorReason(ByVal ctrl As TalvaLor.CtrlWinClass)
         Dim text As String = ctrl.CustomDescription
-        Dim reason As TalvaLor.DisplayErrorReason = ctrl.NoCommunicationDictionaryID(MelriZaCommonModule.IsGridVisible, ApplicationRuntime.PollingModule.IsCalibrationRunning, AppContext.AppContext.CommunicationStatus(0), MelriZaCommonModule.FormStates(FormIndex).Base.Parola_Ok)
+        Dim reason As TalvaLor.DisplayErrorReason = ctrl.NoCommunicationDictionaryID(MelriZaCommonModule.IsGridVisible, ApplicationRuntime.PollingModule.IsCalibrationRunning, AppContext.AppContext.Devices(0), MelriZaCommonModule.FormStates(FormIndex).Base.Parola_Ok)
         ' A reason of 0 adds no text. A reason above 0 indexes ErrorReasonTexts and is appended
         ' after a blank line, for example "Pump" + blank line + reason text.
         If reason > 0 Then text = text & Environment.NewLine & Environment.NewLine & AppContext.AppContext.ErrorReasonTexts(reason)
@@ -414,12 +414,12 @@ Partial Friend Class DisplayController
                 If value Then
                     If _dirtyMarker = "" Then
                         _dirtyMarker = "* "
-                        UpdateTitle("")
+                        UpdateCaption("")
                     End If
                 Else
                     If _dirtyMarker = "* " Then
                         _dirtyMarker = ""
-                        UpdateTitle("")
+                        UpdateCaption("")
                     End If
                 End If
             End If
