@@ -122,6 +122,29 @@ Partial Public Class ChannelsControl
         griglia.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.DisplayedCells)
     End Sub
 
+    ''' <summary>The channels table holds changes not saved yet.</summary>
+    Private Function VerificaModificheCanali() As Boolean
+        Return DeviceDataSet.Tables("Channels").GetChanges() IsNot Nothing
+    End Function
+
+    ''' <summary>The device marked changed when its channels changed.</summary>
+    Private Sub ImpostaModificheCanali(ByVal modificati As Boolean)
+        If modificati Then SetChangedflag(True)
+    End Sub
+
+    ''' <summary>The channels' groups are handled when the device has a groups table.</summary>
+    Private ReadOnly Property GruppiAbilitati As Boolean
+        Get
+            Return DeviceDataSet.Tables.Contains("Groups")
+        End Get
+    End Property
+
+    ''' <summary>A value that is no number shown in red (the bar's text and back colours).</summary>
+    Private Sub LimitaAlCampoNumerico(ByRef testo As String, ByRef colore As Color, ByRef sfondo As Color)
+        Dim numero As Double
+        If Not Double.TryParse(testo, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, numero) Then colore = Color.Red
+    End Sub
+
     ''' <summary>The grid and the navigator shown on the device's Channels table.</summary>
     Public Sub RiempiDataGridCanali()
         CollegaNavigatore(ChannelsNavigator, "Channels")
