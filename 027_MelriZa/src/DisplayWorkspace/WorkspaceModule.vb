@@ -189,10 +189,10 @@ Module WorkspaceModule
         'Contenuto finestre grafiche / carattere
         For intCounter As Integer = 0 To UBound(MelriZaCommonModule.FormStates, 1)
             If MelriZaCommonModule.FormStates(intCounter).Loaded Then
-                If MelriZaCommonModule.ItemControllers(intCounter).IsOpen Then
+                If MelriZaCommonModule.ItemControllers(intCounter).Shown Then
                     Select Case MelriZaCommonModule.FormStates(intCounter).Sottomodalita_comunicazione
-                        Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_VISUALIZZAZIONE, _
-                            DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CARATTERE
+                        Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY, _
+                            DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
                             Try
                                 With ds.Tables("DisplayContents")
                                     Dim dr As DataRow
@@ -438,8 +438,8 @@ Module WorkspaceModule
         For intCounter As Integer = 0 To UBound(MelriZaCommonModule.FormStates, 1)
             If MelriZaCommonModule.FormStates(intCounter).Loaded Then
                 Select Case MelriZaCommonModule.FormStates(intCounter).Sottomodalita_comunicazione
-                    Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_VISUALIZZAZIONE, _
-                        DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CARATTERE
+                    Case DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY, _
+                        DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART
                         ' Windows on the hidden tab go to DisplayFloatingContents without a
                         ' PageIndex or BarIndex. All other windows keep their page and, in docked
                         ' mode, their bar.
@@ -842,7 +842,7 @@ Module WorkspaceModule
         Dim MaxSubScreensIndex As Short = UBound(MelriZaCommonModule.FormStates, 1)
         For j As Integer = 0 To MaxSubScreensIndex
             If MelriZaCommonModule.FormStates(j).Loaded Then
-                If MelriZaCommonModule.ItemControllers(j).IsOpen Then
+                If MelriZaCommonModule.ItemControllers(j).Shown Then
                     If MelriZaCommonModule.ItemControllers(j).PageKey = ActiveWindowProvider.GetActivePageKey() Then
                         Dim xBar As DevComponents.DotNetBar.Bar = xUserControlTabContainer.GetBarFromWindowIndex(j)
                         If xBar.Visible = False Then
@@ -850,11 +850,11 @@ Module WorkspaceModule
                             xBar.RecalcLayout()
                             xBar.Refresh()
                             MelriZaCommonModule.ItemControllers(j).Shown = True
-                            MelriZaCommonModule.ItemControllers(j).SetActive(True)
+                            MelriZaCommonModule.ItemControllers(j).Activate()
 
                         Else
                             MelriZaCommonModule.ItemControllers(j).Shown = True
-                            MelriZaCommonModule.ItemControllers(j).SetActive(True)
+                            MelriZaCommonModule.ItemControllers(j).Activate()
 
                         End If
                     Else
@@ -879,7 +879,7 @@ Module WorkspaceModule
         ImportWorkspaceCore()
         AppContext.AppContext.IsHandled = bGestito
         MainWindowModule.IsUpdating = OnCreazioneAutomatica
-        AppContext.AppContext.RefreshTimer.Start()
+        MainWindow.MainWindowModule.UpdateTimer.Start()
 
     End Sub
     ''' <summary>
@@ -1308,10 +1308,10 @@ Module WorkspaceModule
                                     xBar.RecalcLayout()
                                     xBar.Refresh()
                                     MelriZaCommonModule.ItemControllers(j).Shown = True
-                                    MelriZaCommonModule.ItemControllers(j).SetActive(True)
+                                    MelriZaCommonModule.ItemControllers(j).Activate()
                                 Else
                                     MelriZaCommonModule.ItemControllers(j).Shown = True
-                                    MelriZaCommonModule.ItemControllers(j).SetActive(True)
+                                    MelriZaCommonModule.ItemControllers(j).Activate()
                                 End If
                             Else
                                 MelriZaCommonModule.ItemControllers(j).Shown = True
@@ -1360,5 +1360,14 @@ Module WorkspaceModule
         End If
         Return sNomeFileTemp & "\DisplayFixedAreaWorkspace"
     End Function
+End Module
+End Namespace
+
+Namespace DisplayWorkspace
+''' <summary>The message IDs of the workspace's messages.</summary>
+Module Language_String
+    Public Enum Identifier As Short
+        FILE_NOT_FOUND = 5
+    End Enum
 End Module
 End Namespace

@@ -1129,11 +1129,11 @@ SkipAll:
 
             AppContext.AppContext.Devices(0).ECTCommObj.SCO_DisWren()
             Dim windowTitle As String
-            windowTitle = App.DeviceStatus.CalibrationTools.GetWindowTitle(FormManagement.FormController.ActiveControl)
+            windowTitle = App.DeviceStatus.CalibrationTools.GetWindowTitle(FormController.ActiveControl)
 
-            ' OpenCalibrationMap works on FormManagement.FormController.ActiveControl, not on the
+            ' OpenCalibrationMap works on FormController.ActiveControl, not on the
             ' control whose cell is being written.
-            If ApplicationRuntime.PollingModule.OpenCalibrationMap(windowIndex, pot.DeviceName, 1, FormManagement.FormController.ActiveControl.StoreDescriptorName, 1, pot.ContenutoCampoPerAperturaMappa, pot.Parola_richiesta, pot.IndirizzoAssolutoWwTabSelezionata, windowTitle, False) = True Then
+            If ApplicationRuntime.PollingModule.OpenCalibrationMap(windowIndex, pot.DeviceName, 1, FormController.ActiveControl.StoreDescriptorName, 1, pot.ContenutoCampoPerAperturaMappa, pot.Parola_richiesta, pot.IndirizzoAssolutoWwTabSelezionata, windowTitle, False) = True Then
                 startTime = My.Computer.Clock.TickCount
             End If
             AppContext.AppContext.Devices(0).ECTCommObj.SCO_EnWren()
@@ -1238,7 +1238,7 @@ SkipAll:
 StoreDone:
 
         AppContext.AppContext.MainForm.StoreCommandEnabled = True
-        ApplicationRuntime.PollingModule.RefreshRequested = True
+        ApplicationRuntime.PollingModule.ScanStage = 0
 
         AppContext.AppContext.PollingEnabled = pollingWasEnabled
 
@@ -1872,7 +1872,7 @@ DownloadDone:
             pot.BreakPoint1_SA_FactoryName = sourceRows(0).Item("FactoryName")
             pot.BreakPoint1_SA_Offset = sourceRows(0).Item("OffsetByte")
 
-            pot.BreakPoint1_SA_NbyteSingleValue = DialogService.MessageBoxHelper.GetRowByteCount(sourceRows(0))
+            pot.BreakPoint1_SA_NbyteSingleValue = DialogService.MessageBoxHelper.GetDataSize(sourceRows(0))
 
         Else
             ReDim sourceRows(0)
@@ -1969,7 +1969,7 @@ DownloadDone:
                 'TABELLA SHARED AXES
                 pot.BreakPoint2_SA_FactoryName = sourceRows(0).Item("FactoryName")
                 pot.BreakPoint2_SA_Offset = sourceRows(0).Item("OffsetByte")
-                pot.BreakPoint2_SA_Nbyte = DialogService.MessageBoxHelper.GetRowByteCount(sourceRows(0))
+                pot.BreakPoint2_SA_Nbyte = DialogService.MessageBoxHelper.GetDataSize(sourceRows(0))
 
             Else
                 ReDim sourceRows(0)
@@ -2290,7 +2290,7 @@ DownloadDone:
 
             Call App.KnobControl.KnobController.RecalculateKnobRange(control.windowindex, control)
             If App.KnobControl.KnobController.IsCommunicating Then
-                If control.PotSliderID = 7 Then MelriZaCommonModule.ItemControllers(control.windowindex).SetPointerValue(control, MelriZaCommonModule.ItemControllers(control.windowindex).GetClampedPointerValue(control))
+                If control.PotSliderID = 7 Then MelriZaCommonModule.ItemControllers(control.windowindex).SetPotValue(control, MelriZaCommonModule.ItemControllers(control.windowindex).GetClampedPointerValue(control))
             End If
 
         End If
