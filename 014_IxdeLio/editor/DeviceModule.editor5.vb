@@ -35,5 +35,39 @@ Partial Module DeviceModule
         finestra.StartPosition = FormStartPosition.CenterParent
     End Sub
 
+    ''' <summary>
+    ''' The menu file's lists (table Lists of IxdeLio.SDBX: ID, Type, a text per language L0, L1 ...), as the panels' type
+    ''' lists read them: the first table of the set. Read once from SharedVars.ApplicationMenu.
+    ''' </summary>
+    Private _listsDataSet As DataSet
+    Public ReadOnly Property ListsDataSet As DataSet
+        Get
+            If _listsDataSet Is Nothing Then
+                _listsDataSet = New DataSet
+                If SharedVars.ApplicationMenu IsNot Nothing AndAlso SharedVars.ApplicationMenu.Tables.Contains("Lists") Then _listsDataSet.Tables.Add(SharedVars.ApplicationMenu.Tables("Lists").Copy)
+            End If
+            Return _listsDataSet
+        End Get
+    End Property
+
+    ''' <summary>A new copy of the lists whose DefaultView shows the rows of the selection (IDs are two-digit text).</summary>
+    Public Sub FilterTable(ByVal strSelection As String, ByRef tDatatable As DataTable)
+        tDatatable = ListsDataSet.Tables(0).Copy
+        tDatatable.DefaultView.RowFilter = strSelection
+    End Sub
+
+    ''' <summary>A list box shows the rows of the table's DefaultView: the text in the editor's language, the ID as its value.</summary>
+    Public Sub FillDataCombo(ByVal tabella As DataTable, ByVal lista As ComboBox)
+        lista.DataSource = Nothing
+        lista.DisplayMember = SharedVars.Extern_LinguaSel
+        lista.ValueMember = "ID"
+        lista.DataSource = tabella.DefaultView
+    End Sub
+
+    ''' <summary>True commits the device's pending row changes (the panels mark the device changed through SetChangedflag).</summary>
+    Public Sub SalvataggioFlagSoloCommit(ByVal commit As Boolean)
+        If commit AndAlso DeviceDataSet IsNot Nothing Then DeviceDataSet.AcceptChanges()
+    End Sub
+
 End Module
 End Namespace

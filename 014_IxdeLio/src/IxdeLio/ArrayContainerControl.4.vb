@@ -428,49 +428,49 @@ Partial Public Class ArrayContainerControl
                             Case 0
                                 ' IDs are compared as two-character text, so the leading zero must
                                 ' be kept in every filter ("02", not "2").
-                                TrovaTypesRowsConSelect("(Type='CalibrationObjectType') AND (ID='60')", _dsTipiVariabileArray)
+                                FilterTable("(Type='CalibrationObjectType') AND (ID='60')", _dsTipiVariabileArray)
                                 FillTypeLlist(_dsTipiVariabileArray)
                             Case 1
-                                TrovaTypesRowsConSelect("(Type='CalibrationObjectType') AND (ID='02' OR ID='07' OR ID='62' OR ID='67' OR ID='72')", _dsTipiArray1D)
+                                FilterTable("(Type='CalibrationObjectType') AND (ID='02' OR ID='07' OR ID='62' OR ID='67' OR ID='72')", _dsTipiArray1D)
                                 FillTypeLlist(_dsTipiArray1D)
                             Case 2
-                                TrovaTypesRowsConSelect("(Type='CalibrationObjectType') AND (ID='03' OR ID='08' OR ID='63' OR ID='68' OR ID='73' OR ID='73')", _dsTipiArray2D)
+                                FilterTable("(Type='CalibrationObjectType') AND (ID='03' OR ID='08' OR ID='63' OR ID='68' OR ID='73' OR ID='73')", _dsTipiArray2D)
                                 FillTypeLlist(_dsTipiArray2D)
                             Case 3
                                 ' The shape 3 lists offer only IDs 03 and 05, a narrower set than
                                 ' shape 2.
-                                TrovaTypesRowsConSelect("(Type='CalibrationObjectType') AND (ID='03')", _dsTipiArrayHibrid)
+                                FilterTable("(Type='CalibrationObjectType') AND (ID='03')", _dsTipiArrayHibrid)
                                 FillTypeLlist(_dsTipiArrayHibrid)
 
                         End Select
                     Case 2
                         Select Case Me._codTipo
                             Case 0
-                                TrovaTypesRowsConSelect("(Type='CalibrationObjectType') AND (ID='61')", _dsTipiVariabileArray)
+                                FilterTable("(Type='CalibrationObjectType') AND (ID='61')", _dsTipiVariabileArray)
                                 FillTypeLlist(_dsTipiVariabileArray)
                             Case 1
-                                TrovaTypesRowsConSelect("(Type='CalibrationObjectType') AND (ID='04' OR ID='64' OR ID='74')", _dsTipiArray1D)
+                                FilterTable("(Type='CalibrationObjectType') AND (ID='04' OR ID='64' OR ID='74')", _dsTipiArray1D)
                                 FillTypeLlist(_dsTipiArray1D)
                             Case 2
-                                TrovaTypesRowsConSelect("(Type='CalibrationObjectType') AND (ID='05' OR ID='65' OR ID='75')", _dsTipiArray2D)
+                                FilterTable("(Type='CalibrationObjectType') AND (ID='05' OR ID='65' OR ID='75')", _dsTipiArray2D)
                                 FillTypeLlist(_dsTipiArray2D)
                             Case 3
-                                TrovaTypesRowsConSelect("(Type='CalibrationObjectType') AND (ID='05')", _dsTipiArrayHibrid)
+                                FilterTable("(Type='CalibrationObjectType') AND (ID='05')", _dsTipiArrayHibrid)
                                 FillTypeLlist(_dsTipiArrayHibrid)
                         End Select
                     Case Else
                         Select Case Me._codTipo
                             Case 0
-                                TrovaTypesRowsConSelect("(Type='CalibrationObjectType') AND (ID='60' OR ID='61')", _dsTipiVariabileArray)
+                                FilterTable("(Type='CalibrationObjectType') AND (ID='60' OR ID='61')", _dsTipiVariabileArray)
                                 FillTypeLlist(_dsTipiVariabileArray)
                             Case 1
-                                TrovaTypesRowsConSelect("(Type='CalibrationObjectType') AND (ID='02' OR ID='04' OR ID='07' OR ID='62' OR ID='64' OR ID='67' OR ID='72' OR ID='74')", _dsTipiArray1D)
+                                FilterTable("(Type='CalibrationObjectType') AND (ID='02' OR ID='04' OR ID='07' OR ID='62' OR ID='64' OR ID='67' OR ID='72' OR ID='74')", _dsTipiArray1D)
                                 FillTypeLlist(_dsTipiArray1D)
                             Case 2
-                                TrovaTypesRowsConSelect("(Type='CalibrationObjectType') AND (ID='03' OR ID='05' OR ID='08' OR ID='63' OR ID='65' OR ID='68' OR ID='73' OR ID='75')", _dsTipiArray2D)
+                                FilterTable("(Type='CalibrationObjectType') AND (ID='03' OR ID='05' OR ID='08' OR ID='63' OR ID='65' OR ID='68' OR ID='73' OR ID='75')", _dsTipiArray2D)
                                 FillTypeLlist(_dsTipiArray2D)
                             Case 3
-                                TrovaTypesRowsConSelect("(Type='CalibrationObjectType') AND (ID='03' OR ID='05')", _dsTipiArrayHibrid)
+                                FilterTable("(Type='CalibrationObjectType') AND (ID='03' OR ID='05')", _dsTipiArrayHibrid)
                                 FillTypeLlist(_dsTipiArrayHibrid)
                         End Select
                 End Select

@@ -200,7 +200,7 @@ Partial Public Class ArrayContainerControl
         For Each pDtRow As DataRow In dt.DefaultView.ToTable().Rows
             ' The name comes from the column for the current language: LanguageID 2 reads column
             ' "L2". A DBNull there makes CStr throw, leaving both lists partly filled.
-            TypeNameList.Add(CStr(pDtRow.Item("L" & Trim(Str(VsgNames.LanguageID)))))
+            TypeNameList.Add(CStr(pDtRow.Item("L" & Trim(Str(SharedVars.extern_Selected_Language)))))
             TypeIDList.Add(CInt(pDtRow.Item("ID")))
         Next
         ArrayBar.ChangeItem(30,,, TypeNameList,,,,,,,)

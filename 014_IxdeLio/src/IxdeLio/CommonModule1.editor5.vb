@@ -44,5 +44,21 @@ Partial Module CommonModule1
         Return CStr(CLng(valore))
     End Function
 
+    ''' <summary>
+    ''' True sets the invariant culture on the thread (a point as decimal separator) while a panel reads and writes its
+    ''' numbers, False the culture the editor started with; gives back whether it was set before.
+    ''' </summary>
+    Private ReadOnly CulturaIniziale As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Public Function ForceCulture(ByVal forza As Boolean) As Boolean
+        Dim prima As Boolean = Threading.Thread.CurrentThread.CurrentCulture Is Globalization.CultureInfo.InvariantCulture
+        Threading.Thread.CurrentThread.CurrentCulture = If(forza, Globalization.CultureInfo.InvariantCulture, CulturaIniziale)
+        Return prima
+    End Function
+
+    ''' <summary>An S-record box's number: 0x hex or a whole decimal number.</summary>
+    Public Function ValidEsa3OD(ByVal testo As String) As Boolean
+        Return ValidEsa0x(testo) OrElse IsInt(testo)
+    End Function
+
 End Module
 End Namespace

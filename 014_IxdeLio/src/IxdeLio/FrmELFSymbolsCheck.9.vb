@@ -233,46 +233,46 @@ Partial Public Class FrmELFSymbolsCheck
                             Case 1
                                 Select Case CurrentTable.TableName
                                     Case "CalibrationSharedAxes"
-                                        GetMore("(Type='CalibrationObjectType') AND (ID='60')", DatasetFSC)
+                                        FilterTable("(Type='CalibrationObjectType') AND (ID='60')", DatasetFSC)
                                         FillDataCombo(DatasetFSC, TYPES_LIST)
                                     Case "CalibrationCurves"
-                                        GetMore("(Type='CalibrationObjectType') AND (ID='02' OR ID='07' OR ID='62' OR ID='67' OR ID='72')", PD1_DS)
+                                        FilterTable("(Type='CalibrationObjectType') AND (ID='02' OR ID='07' OR ID='62' OR ID='67' OR ID='72')", PD1_DS)
                                         FillDataCombo(PD1_DS, TYPES_LIST)
                                     Case "CalibrationMaps"
-                                        GetMore("(Type='CalibrationObjectType') AND (ID='03' OR ID='08' OR ID='63' OR ID='68' OR ID='73' OR ID='73')", DatasetFSC_MAP)
+                                        FilterTable("(Type='CalibrationObjectType') AND (ID='03' OR ID='08' OR ID='63' OR ID='68' OR ID='73' OR ID='73')", DatasetFSC_MAP)
                                         FillDataCombo(DatasetFSC_MAP, TYPES_LIST)
                                     Case "CalibrationCuboids"
-                                        GetMore("(Type='CalibrationObjectType') AND (ID='03')", DatasetFSC_CUB)
+                                        FilterTable("(Type='CalibrationObjectType') AND (ID='03')", DatasetFSC_CUB)
                                         FillDataCombo(DatasetFSC_CUB, TYPES_LIST)
                                 End Select
                             Case 2
                                 Select Case CurrentTable.TableName
                                     Case "CalibrationSharedAxes"
-                                        GetMore("(Type='CalibrationObjectType') AND (ID='61')", DatasetFSC)
+                                        FilterTable("(Type='CalibrationObjectType') AND (ID='61')", DatasetFSC)
                                         FillDataCombo(DatasetFSC, TYPES_LIST)
                                     Case "CalibrationCurves"
-                                        GetMore("(Type='CalibrationObjectType') AND (ID='04' OR ID='64' OR ID='74')", PD1_DS)
+                                        FilterTable("(Type='CalibrationObjectType') AND (ID='04' OR ID='64' OR ID='74')", PD1_DS)
                                         FillDataCombo(PD1_DS, TYPES_LIST)
                                     Case "CalibrationMaps"
-                                        GetMore("(Type='CalibrationObjectType') AND (ID='05' OR ID='65' OR ID='75')", DatasetFSC_MAP)
+                                        FilterTable("(Type='CalibrationObjectType') AND (ID='05' OR ID='65' OR ID='75')", DatasetFSC_MAP)
                                         FillDataCombo(DatasetFSC_MAP, TYPES_LIST)
                                     Case "CalibrationCuboids"
-                                        GetMore("(Type='CalibrationObjectType') AND (ID='05')", DatasetFSC_CUB)
+                                        FilterTable("(Type='CalibrationObjectType') AND (ID='05')", DatasetFSC_CUB)
                                         FillDataCombo(DatasetFSC_CUB, TYPES_LIST)
                                 End Select
                             Case Else
                                 Select Case CurrentTable.TableName
                                     Case "CalibrationSharedAxes"
-                                        GetMore("(Type='CalibrationObjectType') AND (ID='60' OR ID='61')", DatasetFSC)
+                                        FilterTable("(Type='CalibrationObjectType') AND (ID='60' OR ID='61')", DatasetFSC)
                                         FillDataCombo(DatasetFSC, TYPES_LIST)
                                     Case "CalibrationCurves"
-                                        GetMore("(Type='CalibrationObjectType') AND (ID='02' OR ID='04' OR ID='07' OR ID='62' OR ID='64' OR ID='67' OR ID='72' OR ID='74')", PD1_DS)
+                                        FilterTable("(Type='CalibrationObjectType') AND (ID='02' OR ID='04' OR ID='07' OR ID='62' OR ID='64' OR ID='67' OR ID='72' OR ID='74')", PD1_DS)
                                         FillDataCombo(PD1_DS, TYPES_LIST)
                                     Case "CalibrationMaps"
-                                        GetMore("(Type='CalibrationObjectType') AND (ID='03' OR ID='05' OR ID='08' OR ID='63' OR ID='65' OR ID='68' OR ID='73' OR ID='75')", DatasetFSC_MAP)
+                                        FilterTable("(Type='CalibrationObjectType') AND (ID='03' OR ID='05' OR ID='08' OR ID='63' OR ID='65' OR ID='68' OR ID='73' OR ID='75')", DatasetFSC_MAP)
                                         FillDataCombo(DatasetFSC_MAP, TYPES_LIST)
                                     Case "CalibrationCuboids"
-                                        GetMore("(Type='CalibrationObjectType') AND (ID='03' OR ID='05')", DatasetFSC_CUB)
+                                        FilterTable("(Type='CalibrationObjectType') AND (ID='03' OR ID='05')", DatasetFSC_CUB)
                                         FillDataCombo(DatasetFSC_CUB, TYPES_LIST)
                                 End Select
                         End Select

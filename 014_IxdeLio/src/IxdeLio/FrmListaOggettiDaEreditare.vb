@@ -318,7 +318,7 @@ Public Class FrmListaOggettiDaEreditare
             ' their colon.
             For k = 0 To UBound(SharedVars.LanguageNames)
                 If CType(ListaCampiDataGrid.Rows(i).Cells("Name").Value, String) = VARNAMEL & k.ToString.Trim Then
-                    If (k <> SharedVars.extern_Selected_Language) And BRISATIXSystemCoding.FilterVarDescLan Then
+                    If (k <> SharedVars.extern_Selected_Language) And ECTSystemCoding.FilterVarDescLan Then
                         ListaCampiDataGrid.Rows(i).Visible = False
                     Else
                         ListaCampiDataGrid.Rows(i).Cells("TranslatedName").Value = CType(ListaCampiDataGrid.Rows(i).Cells("TranslatedName").Value, String).Replace(":", "")
@@ -328,7 +328,7 @@ Public Class FrmListaOggettiDaEreditare
             VARNAMEL = "DescL"
             For k = 0 To UBound(SharedVars.LanguageNames)
                 If CType(ListaCampiDataGrid.Rows(i).Cells("Name").Value, String) = VARNAMEL & k.ToString.Trim Then
-                    If (k <> SharedVars.extern_Selected_Language) And BRISATIXSystemCoding.FilterVarDescLan Then
+                    If (k <> SharedVars.extern_Selected_Language) And ECTSystemCoding.FilterVarDescLan Then
                         ListaCampiDataGrid.Rows(i).Visible = False
                     Else
                         ListaCampiDataGrid.Rows(i).Cells("TranslatedName").Value = CType(ListaCampiDataGrid.Rows(i).Cells("TranslatedName").Value, String).Replace(":", "")
@@ -394,10 +394,10 @@ Public Class FrmListaOggettiDaEreditare
                                 ' Str puts a leading space before positive numbers, so Trim
                                 ' removes it and the ID is padded to two digits. For example, 7
                                 ' becomes "07" and 12 stays "12".
-                                Dim Rowslist() As DataRow = XMLData.Tables(0).Select("(Type='CalibrationObjectType') AND (ID='" & Trim(Str(CTYLoc)).PadLeft(2, "0") & "')")
+                                Dim Rowslist() As DataRow = ListsDataSet.Tables(0).Select("(Type='CalibrationObjectType') AND (ID='" & Trim(Str(CTYLoc)).PadLeft(2, "0") & "')")
                                 SuperDebugPrint(Str(Rowslist.Length))
                                 If Rowslist.Length > 0 Then
-                                    Riga.Cells("Content").Value = Rowslist(0).Item(cDecodedTextFiled)
+                                    Riga.Cells("Content").Value = Rowslist(0).Item(SharedVars.Extern_LinguaSel)
                                 End If
 
 

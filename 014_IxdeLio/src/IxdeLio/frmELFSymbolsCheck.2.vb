@@ -69,9 +69,9 @@ Partial Public Class FrmELFSymbolsCheck
             KXK01XJAARA.ListaElfa.Visible = True
         End If
 
-        ' The regular expression is turned into a pattern for the VB Like operator, which does the
-        ' matching below.
-        Dim TESTO As String = SearchTools.SearchPatternModule.RegExpToLikePattern(Chiave)
+        ' The search text is turned into a pattern for the VB Like operator (* and ? wildcards), which
+        ' does the matching below.
+        Dim TESTO As String = LikeStringWildcardsPlain(Chiave)
         Dim CHIAVEPIENATROVATA As Boolean = False
         Dim RecordAddress As Integer
         Dim RecordNByte As Integer

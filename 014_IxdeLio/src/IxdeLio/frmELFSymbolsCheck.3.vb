@@ -476,7 +476,7 @@ Partial Public Class FrmELFSymbolsCheck
                     Dim Rigaoggi As Integer
                     Rigaoggi = CInt(CurrentTableGrid.Rows(YpB017VBQ2s).Cells("OffsetByte").Value)
 
-                    Dim TrovatoElementoD() As DataRow = DeviceDataSet.Tables("CalibrationTypes").Select("ID = '" & IdTipoCalibrazione & "'")
+                    Dim TrovatoElementoD() As DataRow = DeviceDataSet.Tables("CalibrationTypes").Select("ID = '" & SelectedTable & "'")
                     If TrovatoElementoD.Length = 1 Then
                         Dim currenttrovato As Long
                         currenttrovato = CLng(ValEsa(CStr(TrovatoElementoD(0)("Address"))))

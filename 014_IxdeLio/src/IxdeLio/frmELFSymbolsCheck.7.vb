@@ -139,9 +139,8 @@ Partial Public Class FrmELFSymbolsCheck
             ColPosition = ColPosition + 1
         End If
 
-        ' The upper bound is inclusive, so language indexes from 0 to maxDBTableVariableCount are
-        ' checked.
-        For ii As Integer = 0 To ModuleVariables.Configuration.maxDBTableVariableCount
+        ' The upper bound is inclusive, so every language index of the editor is checked.
+        For ii As Integer = 0 To UBound(SharedVars.LanguageNames)
             Dim nomecol As String = "VarNameL" + Trim(Str(ii))
             If CurrentTable.Columns.Contains(nomecol) Then
                 elfcheckgrid.Columns.Add(nomecol, nomecol)
@@ -157,8 +156,8 @@ Partial Public Class FrmELFSymbolsCheck
                 elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).HeaderText = GetLangItem("frmELFSymbolsCheck", "CO_DESCRIPTION", Nothing)
                 ' Of the description columns, only the one for the selected language is shown and
                 ' given a display position.
-                elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).Visible = ii = LanguageSelected
-                If ii = LanguageSelected Then
+                elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).Visible = ii = SharedVars.extern_Selected_Language
+                If ii = SharedVars.extern_Selected_Language Then
                     elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).DisplayIndex = ColPosition
                     ColPosition = ColPosition + 1
                 End If
