@@ -944,5 +944,16 @@ Public Class XMLClass
         GC.SuppressFinalize(Me)
     End Sub
 
+    ''' <summary>
+    ''' Whether the interface's permission key gives this user its rights (byte 15, bit 1), read again through
+    ''' CheckAutorizzazioni: False without a connection to the communication server or without the right.
+    ''' </summary>
+    Public ReadOnly Property UtenteAbilitato As Boolean
+        Get
+            CheckAutorizzazioni()
+            Return UtenteConAbilitazioni
+        End Get
+    End Property
+
 End Class
 End Namespace

@@ -95,7 +95,7 @@ Partial Public Class ArrayContainerControl
                 Call Aggiorna_Contenuto_Database()
 
                 BindArrayGroups(Me, DeviceDataSet.Tables(NomeTabella).Select("CalibrationTypeID='" & _
-                                                      FormuleIniziali.ArrayCalibrationTypeID & _
+                                                      CurrentCalibrationTypeID & _
                                                       "'").Length > 0)
 
 
@@ -121,7 +121,7 @@ Partial Public Class ArrayContainerControl
 
                 ' The splitter is shown only if at least one remaining row has the array
                 ' calibration type.
-                MainSplitter.Visible = (DeviceDataSet.Tables(NomeTabella).Select("CalibrationTypeID = '" & FormuleIniziali.ArrayCalibrationTypeID & "'").Length > 0)
+                MainSplitter.Visible = (DeviceDataSet.Tables(NomeTabella).Select("CalibrationTypeID = '" & CurrentCalibrationTypeID & "'").Length > 0)
 
                 ' CambiaRecordSecco is skipped when the table is now empty, because there is no
                 ' current record to refresh.
@@ -152,7 +152,7 @@ Partial Public Class ArrayContainerControl
         ReadOnly_Array = False
 
 
-        MainSplitter.Visible = (DeviceDataSet.Tables(NomeTabella).Select("CalibrationTypeID = '" & FormuleIniziali.ArrayCalibrationTypeID & "'").Length > 0)
+        MainSplitter.Visible = (DeviceDataSet.Tables(NomeTabella).Select("CalibrationTypeID = '" & CurrentCalibrationTypeID & "'").Length > 0)
 
         Dim Col As DataGridViewColumn
         For Each Col In ARRAY_ALL.Columns

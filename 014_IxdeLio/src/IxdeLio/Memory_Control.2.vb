@@ -201,7 +201,7 @@ Partial Public Class Memory_Control
 
                 ' Both the record's learn flag and software approval are needed to show the learn
                 ' parameters.
-                learnGB.Visible = CBool(MemoryMapDataRow("LearnEnable")) And SoftwareApproved
+                learnGB.Visible = CBool(MemoryMapDataRow("LearnEnable")) And VersioneEnabledLearn
 
                 ' Learn settings can only be edited in mode 1.
                 LearnEnable.Enabled = (ModeComboBox.SelectedIndex = 1)

@@ -280,7 +280,7 @@ Partial Public Class Memory_Control
         If DuranteInizializzazione Then Exit Sub
         ' ModeBox is filled from ModeComboBox, so picking a mode writes the index into the current
         ' row.
-        DevexModule.AggiornaModificheDatatable(CType(MemoryMapNavigator.BindingSource.Current, DataRowView).Row, ModeBox, False, "", False, False)
+        CommonModule1.TextBoxLostFocusHandler(ModeBox, MemoryMapNavigator.BindingSource.Position, "MemoryMap")
     End Sub
     Private Sub BinaryBox_CheckStateChanged(sender As Object, e As EventArgs) Handles BinaryBox.CheckStateChanged
         If Not MMReadyToWork Then Exit Sub

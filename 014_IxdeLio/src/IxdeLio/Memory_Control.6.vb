@@ -403,7 +403,7 @@ Partial Public Class Memory_Control
         ' With no saved directory, browsing starts in the DEVICE folder under the data directory.
         If LastDir = "" Then LastDir = GET_Directory_Data_ECT("") & "\DEVICE\"
 
-        If ApriFile(Me, pathname, ML.Classes.TranslationHandler(Of ML.Enums.DevEditor).GetTranslation("Open_Ext_App_Title_Generic", "STANDARD_OPEN"),,, LastDir, "File (*.*)|*.*") Then
+        If ApriFile(FindForm(), pathname, Determina_titolo_filedialog(SharedVars, "Open_Ext_App_Title_Generic", "STANDARD_OPEN"), "", "", LastDir, "File (*.*)|*.*") Then
 
             ' The folder of the chosen file is saved only on a confirmed choice, so the next
             ' browse starts there.
@@ -465,7 +465,7 @@ Partial Public Class Memory_Control
                     If Not currRow.Table.Columns.Contains("SRecordAutoGen") Then
                         ' The new column defaults to False, and the next line sets the current row
                         ' to the box state.
-                        currRow.Table.Columns.Add(AggiungiCampo("SRecordAutoGen", TypeCodes.Boolean, False))
+                        currRow.Table.Columns.Add(AggiungiCampo("SRecordAutoGen", CalneZa.CommonModuleAC.TyDataColumn.BooleanType, False))
                     End If
                     DeviceDataSet.Tables("MemoryMap").Rows(currIndex)("SRecordAutoGen") = AutomaticallyCreateS19CopyOfHdrCptFile.Checked
                     ' Only this flag also calls Settaggio_cambiamento_data_source, because this

@@ -464,7 +464,7 @@ Partial Public Class Values_Control
                     RichiamaSalvataggioLayout()
                     ' The flag passed is whether any value is left for the current
                     ' CalibrationTypeID.
-                    NotificaCheStiAltAccorgendo(DeviceDataSet.Tables("CalibrationValues").Select("CalibrationTypeID='" & CalibrationTypeID & "'").Length > 0)
+                    NotificaCheStiAltAccorgendo(DeviceDataSet.Tables("CalibrationValues").Select("CalibrationTypeID='" & CurrentCalibrationTypeID & "'").Length > 0)
                     ' With the values filter active, the filter is re-run and the dependent lists
                     ' are rebuilt to match the remaining rows.
                     If DatabaseLogin.FiltroValuesAttivo Then
@@ -484,7 +484,7 @@ Partial Public Class Values_Control
                     Setta_e_valuta_SelectSuSelectedCalibrationScaling()
                     ' The main control refreshes its record only when values of this calibration
                     ' type remain.
-                    If DeviceDataSet.Tables("CalibrationValues").Select("CalibrationTypeID = '" & CalibrationTypeID & "'").Length > 0 Then
+                    If DeviceDataSet.Tables("CalibrationValues").Select("CalibrationTypeID = '" & CurrentCalibrationTypeID & "'").Length > 0 Then
                         MainFormWrapper.MainUserControlRef().CambiaRecordSecco()
                     End If
                     SetLayoutNeeded()

@@ -635,7 +635,7 @@ Partial Public Class BpControl
 
                 Dim myownrequester As String() = New String() {}
 
-                Dim mystringa As String = RichiediStringaTestuale(SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 20, myownrequester, mytestvar, "0123456789", TestBoolean, False)
+                Dim mystringa As String = Filtered_Gestione_InputBox(SharedVars, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 20, myownrequester, mytestvar, "0123456789", TestBoolean, False)
                 If TestBoolean Then Exit Sub
 
                 If Trim(mystringa) <> "" Then
@@ -1258,7 +1258,7 @@ Partial Public Class BpControl
     End Sub
 
     ''' <summary>
-    ''' Lets the user pick a validated shared axis with calibration type NUM_CalTyp. Row counts
+    ''' Lets the user pick a validated shared axis with calibration type CurrentCalibrationTypeID. Row counts
     ''' follow the same rules as for the reference channel, with message 93 for duplicates. The row
     ''' is written and the arrays reloaded only for control types 1 and 2. Without SQL, the incoming
     ''' name is written back unchanged.
@@ -1280,7 +1280,7 @@ Partial Public Class BpControl
             mylist.My_Record = Nothing
             mylist.My_List = New DataTable
             mylist.My_List = DeviceDataSet.Tables("CalibrationSharedAxes").Copy
-            mylist.My_Rowfilter = "(FactoryName <> '') AND (Validated=true) AND (CalibrationTypeID='" & NUM_CalTyp & "')"
+            mylist.My_Rowfilter = "(FactoryName <> '') AND (Validated=true) AND (CalibrationTypeID='" & CurrentCalibrationTypeID & "')"
             mylist.My_ColumnNameToSort = "FactoryName"
 
             mylist.My_ColumnNamesToShowInTheVariableList = New String(0, 1) {{"FactoryName", GetLangItem("frmDeviceEditor", "LABEL_C_FACTORYNAME")}}
@@ -1299,7 +1299,7 @@ Partial Public Class BpControl
                 Exit Sub
             End If
 
-            myRows = DeviceDataSet.Tables("CalibrationSharedAxes").Select("(FactoryName = '" & mystringatok.Replace("'", "''") & "') AND (Address <> '') AND (Validated=true) AND (CalibrationTypeID='" & NUM_CalTyp & "')")
+            myRows = DeviceDataSet.Tables("CalibrationSharedAxes").Select("(FactoryName = '" & mystringatok.Replace("'", "''") & "') AND (Address <> '') AND (Validated=true) AND (CalibrationTypeID='" & CurrentCalibrationTypeID & "')")
 
             RiduciRigheInBaseACase2(myRows, "FactoryName", mystringatok, True)
             Dim numrowstrovate As Integer = myRows.Length

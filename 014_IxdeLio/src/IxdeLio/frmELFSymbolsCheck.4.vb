@@ -1,6 +1,7 @@
 #Region "Imports"
 
 Imports IxdeLio.ListaVariabiliElfe
+Imports CalneZa
 
 #End Region
 
