@@ -56,14 +56,6 @@ Partial Module DeviceModule
         tDatatable.DefaultView.RowFilter = strSelection
     End Sub
 
-    ''' <summary>A list box shows the rows of the table's DefaultView: the text in the editor's language, the ID as its value.</summary>
-    Public Sub FillDataCombo(ByVal tabella As DataTable, ByVal lista As ComboBox)
-        lista.DataSource = Nothing
-        lista.DisplayMember = SharedVars.Extern_LinguaSel
-        lista.ValueMember = "ID"
-        lista.DataSource = tabella.DefaultView
-    End Sub
-
     ''' <summary>True commits the device's pending row changes (the panels mark the device changed through SetChangedflag).</summary>
     Public Sub SalvataggioFlagSoloCommit(ByVal commit As Boolean)
         If commit AndAlso DeviceDataSet IsNot Nothing Then DeviceDataSet.AcceptChanges()

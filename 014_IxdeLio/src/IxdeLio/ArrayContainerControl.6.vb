@@ -51,21 +51,21 @@ Partial Class ArrayContainerControl
         Dim MainProps As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
         ' These keys are the item ids that come back as itemId in the change handler.
         ' Dictionary.Add throws on a duplicate key, so each id is used once per group.
-        MainProps.Add(0, New ValnoTix.Types.propertyItem("FactoryName", GetLangItem("frmDeviceEditor", "LABEL_CH_FACTORYNAME", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(0, New ValnoTix.Types.propertyItem("FactoryName", GetLangItem("frmDeviceEditor", "LABEL_CH_FACTORYNAME", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not ModalitaAvanzata, True, ArrayBar.EnabledControlForeColor, Nothing))
         MainProps.Add(30, New ValnoTix.Types.propertyItem("Type", GetLangItem("frmDeviceEditor", "LABEL_C_TYPE", Nothing), PROPERTYCONTROL_ITEMTYPE.COMBOBOX, Nothing, Nothing, TypeNameList))
-        MainProps.Add(1, New ValnoTix.Types.propertyItem("Address", GetLangItem("frmDeviceEditor", "LABEL_CH_ADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, False, NOT_USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(1, New ValnoTix.Types.propertyItem("Address", GetLangItem("frmDeviceEditor", "LABEL_CH_ADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, False, ModalitaAvanzata, ArrayBar.EnabledControlForeColor, Nothing))
         Dim MinV As Double
         Dim MaxV As Double
         ' The offset is bounded from 0 to &H7FFFFFFF (2147483647), the largest positive 32-bit
         ' value.
-        MainProps.Add(3, New ValnoTix.Types.propertyItem("OffsetByte", GetLangItem("frmDeviceEditor", "LABEL_C_OFFSETBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing, -1, 0, &H7FFFFFFFL))
+        MainProps.Add(3, New ValnoTix.Types.propertyItem("OffsetByte", GetLangItem("frmDeviceEditor", "LABEL_C_OFFSETBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not ModalitaAvanzata, True, ArrayBar.EnabledControlForeColor, Nothing, -1, 0, &H7FFFFFFFL))
         ' The byte count starts at 1, so a zero-length array falls outside the range.
         MinV = 1
         MaxV = &H7FFFFFFFL
-        MainProps.Add(5, New ValnoTix.Types.propertyItem("NByte", GetLangItem("frmDeviceEditor", "LABEL_C_NBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing, -1, MinV, MaxV))
-        MainProps.Add(7, New ValnoTix.Types.propertyItem("UseMaxSize", GetLangItem("frmDeviceEditor", "LABEL_X_USEMAXSIZE", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, NOT_USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
-        MainProps.Add(8, New ValnoTix.Types.propertyItem("Signed", GetLangItem("frmDeviceEditor", "LABEL_CH_SIGNED", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing))
-        MainProps.Add(9, New ValnoTix.Types.propertyItem("Float", GetLangItem("frmDeviceEditor", "LABEL_CH_FLOAT", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, NOT_USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(5, New ValnoTix.Types.propertyItem("NByte", GetLangItem("frmDeviceEditor", "LABEL_C_NBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not ModalitaAvanzata, True, ArrayBar.EnabledControlForeColor, Nothing, -1, MinV, MaxV))
+        MainProps.Add(7, New ValnoTix.Types.propertyItem("UseMaxSize", GetLangItem("frmDeviceEditor", "LABEL_X_USEMAXSIZE", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, ModalitaAvanzata, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(8, New ValnoTix.Types.propertyItem("Signed", GetLangItem("frmDeviceEditor", "LABEL_CH_SIGNED", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, Not ModalitaAvanzata, True, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(9, New ValnoTix.Types.propertyItem("Float", GetLangItem("frmDeviceEditor", "LABEL_CH_FLOAT", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, ModalitaAvanzata, ArrayBar.EnabledControlForeColor, Nothing))
         MainProps.Add(12, New ValnoTix.Types.propertyItem("NByteSingleValue", GetLangItem("frmDeviceEditor", "LABEL_C_NBYTESINGLEVALUE", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, False, True, ArrayBar.EnabledControlForeColor, Nothing))
         MainProps.Add(10, New ValnoTix.Types.propertyItem("EquiSpaced", GetLangItem("frmDeviceEditor", "LABEL_C_EQUISPACED", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX))
 
@@ -83,16 +83,16 @@ Partial Class ArrayContainerControl
 
         NameProps.Add(16, New ValnoTix.Types.propertyItem("DescL" & Trim(Str(Lingua)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT))
 
-        NameProps.Add(17, New ValnoTix.Types.propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, "", Nothing, USED_IN_ELF, USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
+        NameProps.Add(17, New ValnoTix.Types.propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, "", Nothing, Asap3Abilitato, Asap3Abilitato, ArrayBar.EnabledControlForeColor, Nothing))
 
-        NameProps.Add(18, New ValnoTix.Types.propertyItem("ASAP3UsesELFAddress", GetLangItem("frmDeviceEditor", "LABEL_C_ASAP3USESELFADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, USED_IN_ELF, USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
+        NameProps.Add(18, New ValnoTix.Types.propertyItem("ASAP3UsesELFAddress", GetLangItem("frmDeviceEditor", "LABEL_C_ASAP3USESELFADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, Asap3Abilitato, Asap3Abilitato, ArrayBar.EnabledControlForeColor, Nothing))
         'Name
         AvailableGroups.Add(1, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NAMESPROPERTYGROUP", Nothing), NameProps, True, True))
 
         '****************EV*********************************
         Dim EVProps As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
-        ' The item is shown only when both NOT_USED_IN_ELF and ASAP2_EXPORT_ENABLED hold.
-        EVProps.Add(60, New ValnoTix.Types.propertyItem("Exportable", GetLangItem("frmDeviceEditor", "LABEL_C_EXPORTTOASAP2", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, True, NOT_USED_IN_ELF And ASAP2_EXPORT_ENABLED))
+        ' The item is shown only when both ModalitaAvanzata and ASAP2_EXPORT_ENABLED hold.
+        EVProps.Add(60, New ValnoTix.Types.propertyItem("Exportable", GetLangItem("frmDeviceEditor", "LABEL_C_EXPORTTOASAP2", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, True, ModalitaAvanzata And ASAP2_EXPORT_ENABLED))
         EVProps.Add(61, New ValnoTix.Types.propertyItem("Open", GetLangItem("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, True, True, Nothing, Nothing, -1, Double.NaN, Double.NaN, GetLangItem("ToolTip", "OPENVARIABLE", Nothing)))
 
         'Name

@@ -111,7 +111,7 @@ Partial Public Class FrmELFSymbolsCheck
 
         CalcResultCount()
 
-        Dim NByteSingleValue As Integer = CType(MyMeasureSetClass.NByteSingleValue, Integer)
+        Dim NByteSingleValue As Integer = globale.ELFVarSize
 
         Dim Type As Integer = CType(TYPES_LIST.SelectedValue, Integer)
 
@@ -400,7 +400,7 @@ Partial Public Class FrmELFSymbolsCheck
         ' SelectedIndexChanged handler skip recalculation during binding.
         cbo.Enabled = False
         cbo.DataSource = bs.DataSource
-        cbo.DisplayMember = TableAdapter.VariableName
+        cbo.DisplayMember = SharedVars.Extern_LinguaSel
         ' SelectedValue is the row's ID, which the handlers above read as the type code.
         cbo.ValueMember = "ID"
         cbo.Enabled = True

@@ -45,14 +45,14 @@ Partial Public Class FrmELFSymbolsCheck
     Private Sub RealTimeSearch_CheckedChanged(sender As Object, e As EventArgs) Handles RealTimeSearch.CheckedChanged
         If RealTimeSearch.Checked Then
             ' The setting is stored as the string "True" or "False".
-            GeneralSettings.SetGeneralSetting("RealTimeSearch", New JalroTec(Boolean.TrueString))
+            ApplicationLevelSettingsObj.SetGeneralSetting("RealTimeSearch", New JalroTec(Boolean.TrueString))
             RealTimeSearchEnabled = True
             Dim s As String = NewName.Text
             ' Turning real-time search on runs a search at once with the current text. Turning it
             ' off leaves the list as it is.
             AggiornaListaVariabili(s, False)
         Else
-            GeneralSettings.SetGeneralSetting("RealTimeSearch", New JalroTec(Boolean.FalseString))
+            ApplicationLevelSettingsObj.SetGeneralSetting("RealTimeSearch", New JalroTec(Boolean.FalseString))
             RealTimeSearchEnabled = False
         End If
     End Sub
@@ -190,7 +190,7 @@ Partial Public Class FrmELFSymbolsCheck
 #Region " code view "
     Private Sub close_button_system_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs)
         ' The form closes itself only while all forms are being closed.
-        If Not DeviceEditorAddin.ClosingAllForms Then Exit Sub
+        If Not ClosingApplication Then Exit Sub
         Try
             Me.Close()
         Catch ex As Exception
@@ -223,7 +223,7 @@ Partial Public Class FrmELFSymbolsCheck
                 TYPES_LIST.Visible = True
                 Select Case CurrentTable.TableName
                     Case "CalibrationValues"
-                        FillDataCombo(DatasetFSC_ECT, TYPES_LIST)
+                        FillCombo(DatasetFSC_ECT, TYPES_LIST)
                         Dimensionslayout.Visible = False
                     Case Else
                         ' The offered types depend on the byte size of one value: 1-byte and
@@ -234,46 +234,46 @@ Partial Public Class FrmELFSymbolsCheck
                                 Select Case CurrentTable.TableName
                                     Case "CalibrationSharedAxes"
                                         FilterTable("(Type='CalibrationObjectType') AND (ID='60')", DatasetFSC)
-                                        FillDataCombo(DatasetFSC, TYPES_LIST)
+                                        FillCombo(DatasetFSC, TYPES_LIST)
                                     Case "CalibrationCurves"
                                         FilterTable("(Type='CalibrationObjectType') AND (ID='02' OR ID='07' OR ID='62' OR ID='67' OR ID='72')", PD1_DS)
-                                        FillDataCombo(PD1_DS, TYPES_LIST)
+                                        FillCombo(PD1_DS, TYPES_LIST)
                                     Case "CalibrationMaps"
                                         FilterTable("(Type='CalibrationObjectType') AND (ID='03' OR ID='08' OR ID='63' OR ID='68' OR ID='73' OR ID='73')", DatasetFSC_MAP)
-                                        FillDataCombo(DatasetFSC_MAP, TYPES_LIST)
+                                        FillCombo(DatasetFSC_MAP, TYPES_LIST)
                                     Case "CalibrationCuboids"
                                         FilterTable("(Type='CalibrationObjectType') AND (ID='03')", DatasetFSC_CUB)
-                                        FillDataCombo(DatasetFSC_CUB, TYPES_LIST)
+                                        FillCombo(DatasetFSC_CUB, TYPES_LIST)
                                 End Select
                             Case 2
                                 Select Case CurrentTable.TableName
                                     Case "CalibrationSharedAxes"
                                         FilterTable("(Type='CalibrationObjectType') AND (ID='61')", DatasetFSC)
-                                        FillDataCombo(DatasetFSC, TYPES_LIST)
+                                        FillCombo(DatasetFSC, TYPES_LIST)
                                     Case "CalibrationCurves"
                                         FilterTable("(Type='CalibrationObjectType') AND (ID='04' OR ID='64' OR ID='74')", PD1_DS)
-                                        FillDataCombo(PD1_DS, TYPES_LIST)
+                                        FillCombo(PD1_DS, TYPES_LIST)
                                     Case "CalibrationMaps"
                                         FilterTable("(Type='CalibrationObjectType') AND (ID='05' OR ID='65' OR ID='75')", DatasetFSC_MAP)
-                                        FillDataCombo(DatasetFSC_MAP, TYPES_LIST)
+                                        FillCombo(DatasetFSC_MAP, TYPES_LIST)
                                     Case "CalibrationCuboids"
                                         FilterTable("(Type='CalibrationObjectType') AND (ID='05')", DatasetFSC_CUB)
-                                        FillDataCombo(DatasetFSC_CUB, TYPES_LIST)
+                                        FillCombo(DatasetFSC_CUB, TYPES_LIST)
                                 End Select
                             Case Else
                                 Select Case CurrentTable.TableName
                                     Case "CalibrationSharedAxes"
                                         FilterTable("(Type='CalibrationObjectType') AND (ID='60' OR ID='61')", DatasetFSC)
-                                        FillDataCombo(DatasetFSC, TYPES_LIST)
+                                        FillCombo(DatasetFSC, TYPES_LIST)
                                     Case "CalibrationCurves"
                                         FilterTable("(Type='CalibrationObjectType') AND (ID='02' OR ID='04' OR ID='07' OR ID='62' OR ID='64' OR ID='67' OR ID='72' OR ID='74')", PD1_DS)
-                                        FillDataCombo(PD1_DS, TYPES_LIST)
+                                        FillCombo(PD1_DS, TYPES_LIST)
                                     Case "CalibrationMaps"
                                         FilterTable("(Type='CalibrationObjectType') AND (ID='03' OR ID='05' OR ID='08' OR ID='63' OR ID='65' OR ID='68' OR ID='73' OR ID='75')", DatasetFSC_MAP)
-                                        FillDataCombo(DatasetFSC_MAP, TYPES_LIST)
+                                        FillCombo(DatasetFSC_MAP, TYPES_LIST)
                                     Case "CalibrationCuboids"
                                         FilterTable("(Type='CalibrationObjectType') AND (ID='03' OR ID='05')", DatasetFSC_CUB)
-                                        FillDataCombo(DatasetFSC_CUB, TYPES_LIST)
+                                        FillCombo(DatasetFSC_CUB, TYPES_LIST)
                                 End Select
                         End Select
                         ' Only tables other than Channels and CalibrationValues push the chosen

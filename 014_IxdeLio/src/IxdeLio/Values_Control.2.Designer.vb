@@ -70,22 +70,22 @@ Partial Class Values_Control
         Dim tmpPropertyItems As Dictionary(Of Integer, propertyItem)
         '---------- tab generali--------
         tmpPropertyItems = New Dictionary(Of Integer, propertyItem)
-        tmpPropertyItems.Add(0, New propertyItem("FactoryName", GetLangItem("frmDeviceEditor", "LABEL_CH_FACTORYNAME", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor))
+        tmpPropertyItems.Add(0, New propertyItem("FactoryName", GetLangItem("frmDeviceEditor", "LABEL_CH_FACTORYNAME", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not ModalitaAvanzata, True, ValuesBar.EnabledControlForeColor))
         tmpPropertyItems.Add(30, New propertyItem("Type", GetLangItem("frmDeviceEditor", "LABEL_C_TYPE", Nothing), PROPERTYCONTROL_ITEMTYPE.COMBOBOX, Nothing, Nothing, TypeNameList, True, True))
         tmpPropertyItems.Add(31, New propertyItem("SubType", GetLangItem("frmDeviceEditor", "LABEL_C_SUBTYPE", Nothing), PROPERTYCONTROL_ITEMTYPE.COMBOBOX, Nothing, Nothing, SubTypeNameList, True, True))
-        tmpPropertyItems.Add(1, New propertyItem("Address", GetLangItem("frmDeviceEditor", "LABEL_CH_ADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, enableASAP2, ValuesBar.EnabledControlForeColor))
+        tmpPropertyItems.Add(1, New propertyItem("Address", GetLangItem("frmDeviceEditor", "LABEL_CH_ADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, ModalitaAvanzata, ValuesBar.EnabledControlForeColor))
         Dim nBitMin As Double = 0
         Dim nBitMax As Double = 7
-        tmpPropertyItems.Add(3, New propertyItem("OffsetByte", GetLangItem("frmDeviceEditor", "LABEL_C_OFFSETBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor, , , 0, &H7FFFFFFF))
-        tmpPropertyItems.Add(4, New propertyItem("OffsetBit", GetLangItem("frmDeviceEditor", "LABEL_C_OFFSETBIT", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor, , , 0, &H7FFFFFFF))
+        tmpPropertyItems.Add(3, New propertyItem("OffsetByte", GetLangItem("frmDeviceEditor", "LABEL_C_OFFSETBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not ModalitaAvanzata, True, ValuesBar.EnabledControlForeColor, , , 0, &H7FFFFFFF))
+        tmpPropertyItems.Add(4, New propertyItem("OffsetBit", GetLangItem("frmDeviceEditor", "LABEL_C_OFFSETBIT", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not ModalitaAvanzata, True, ValuesBar.EnabledControlForeColor, , , 0, &H7FFFFFFF))
         Dim nByteMin As Double = 0
         Dim nByteMax As Double = 32767
-        tmpPropertyItems.Add(5, New propertyItem("NByte", GetLangItem("frmDeviceEditor", "LABEL_C_NBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor, , , nByteMin, nByteMax))
-        tmpPropertyItems.Add(6, New propertyItem("NBit", GetLangItem("frmDeviceEditor", "LABEL_C_NBIT", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not enableASAP2, True, ValuesBar.EnabledControlForeColor, , , nBitMin, nBitMax))
+        tmpPropertyItems.Add(5, New propertyItem("NByte", GetLangItem("frmDeviceEditor", "LABEL_C_NBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not ModalitaAvanzata, True, ValuesBar.EnabledControlForeColor, , , nByteMin, nByteMax))
+        tmpPropertyItems.Add(6, New propertyItem("NBit", GetLangItem("frmDeviceEditor", "LABEL_C_NBIT", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not ModalitaAvanzata, True, ValuesBar.EnabledControlForeColor, , , nBitMin, nBitMax))
 
-        tmpPropertyItems.Add(7, New propertyItem("UseMaxSize", GetLangItem("frmDeviceEditor", "LABEL_X_USEMAXSIZE", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, enableASAP2))
-        tmpPropertyItems.Add(8, New propertyItem("Signed", GetLangItem("frmDeviceEditor", "LABEL_CH_SIGNED", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, Not enableASAP2, True))
-        tmpPropertyItems.Add(9, New propertyItem("Float", GetLangItem("frmDeviceEditor", "LABEL_CH_FLOAT", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, enableASAP2))
+        tmpPropertyItems.Add(7, New propertyItem("UseMaxSize", GetLangItem("frmDeviceEditor", "LABEL_X_USEMAXSIZE", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, ModalitaAvanzata))
+        tmpPropertyItems.Add(8, New propertyItem("Signed", GetLangItem("frmDeviceEditor", "LABEL_CH_SIGNED", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, Not ModalitaAvanzata, True))
+        tmpPropertyItems.Add(9, New propertyItem("Float", GetLangItem("frmDeviceEditor", "LABEL_CH_FLOAT", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, ModalitaAvanzata))
 
         tmpPropertyGroups.Add(0, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_MAINPROPERTYGROUP", Nothing), tmpPropertyItems, True, True))
 
@@ -95,8 +95,8 @@ Partial Class Values_Control
         tmpPropertyItems.Add(15, New propertyItem("VarNameL" & Trim(Str(SharedVars.extern_Selected_Language)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, True, True))
         tmpPropertyItems.Add(16, New propertyItem("DescL" & Trim(Str(SharedVars.extern_Selected_Language)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, True, True))
         '-----------ASAP3 tab 
-        tmpPropertyItems.Add(17, New propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, "", Nothing, ENABLEASAP3, ENABLEASAP3, Nothing, Nothing))
-        tmpPropertyItems.Add(18, New propertyItem("ASAP3UsesELFAddress", GetLangItem("frmDeviceEditor", "LABEL_C_ASAP3USESELFADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, ENABLEASAP3, ENABLEASAP3))
+        tmpPropertyItems.Add(17, New propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, "", Nothing, Asap3Abilitato, Asap3Abilitato, Nothing, Nothing))
+        tmpPropertyItems.Add(18, New propertyItem("ASAP3UsesELFAddress", GetLangItem("frmDeviceEditor", "LABEL_C_ASAP3USESELFADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, Asap3Abilitato, Asap3Abilitato))
         tmpPropertyGroups.Add(1, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NAMESPROPERTYGROUP", Nothing), tmpPropertyItems, True, True))
 
         '-------------- tab ui
@@ -133,7 +133,7 @@ Partial Class Values_Control
         tmpPropertyItems = New Dictionary(Of Integer, propertyItem)
 
 
-        tmpPropertyItems.Add(60, New propertyItem("Exportable", GetLangItem("frmDeviceEditor", "LABEL_C_EXPORTTOASAP2", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, True, enableASAP2 And ASAP2_version_5))
+        tmpPropertyItems.Add(60, New propertyItem("Exportable", GetLangItem("frmDeviceEditor", "LABEL_C_EXPORTTOASAP2", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, True, ModalitaAvanzata And ASAP2_version_5))
         tmpPropertyItems.Add(61, New propertyItem("Open", GetLangItem("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, True, True, , , , , , GetLangItem("ToolTip", "OPENVARIABLE", Nothing)))
 
 

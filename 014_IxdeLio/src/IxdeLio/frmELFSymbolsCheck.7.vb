@@ -282,7 +282,7 @@ Partial Public Class FrmELFSymbolsCheck
                     ' the end of the wrap.
                     OldRowIndex = 0
                 End If
-                SearchedFactoryName = Al3Tasti(UCase(Trim(RICERCATO.Text)))
+                SearchedFactoryName = LikeStringWildcardsPlain(UCase(Trim(RICERCATO.Text)))
 
                 ' The search wraps around: it runs from the row after the current one to the end,
                 ' then from 0 up to the current row, so the current row is tested last. Both sides
