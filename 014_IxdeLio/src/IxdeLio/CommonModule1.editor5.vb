@@ -60,5 +60,12 @@ Partial Module CommonModule1
         Return ValidEsa0x(testo) OrElse IsInt(testo)
     End Function
 
+
+    ''' <summary>The languages of the menu texts and of the devices' VarNameL/DescL columns: L0 Italian, L1 English.</summary>
+    Public Enum LanguageEnum
+        it = 0
+        en = 1
+    End Enum
+
 End Module
 End Namespace

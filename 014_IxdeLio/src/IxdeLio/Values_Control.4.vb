@@ -20,7 +20,7 @@ Partial Public Class Values_Control
         If flag_dataSetChanging Then Exit Sub
 
         If EditorPanel.Enabled Then
-            If flag_EditorPronto Then
+            If StartupModule.ApplicationReady Then
                 If Not frmBackTo_BlindUp_Load Then
                     If Me.Values_Navigator IsNot Nothing Then
                         If Me.Values_Navigator.BindingSource IsNot Nothing Then
@@ -32,7 +32,7 @@ Partial Public Class Values_Control
                                 ' NByte) and is restored with the returned value after the loading
                                 ' calls. While flag_dataSetChanging is set, a new call exits at
                                 ' the first check.
-                                Dim temp1 As Boolean = frmDeviceEditor.SetFlagDataSetChanging(True)
+                                Dim temp1 As Boolean = SetFlagDataSetChanging(True)
 
                                 If Not MainSplitContainer.Visible Then MainSplitContainer.Visible = True
 
@@ -64,7 +64,7 @@ Partial Public Class Values_Control
                                             CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("SubType") = subtype
                                         End If
                                         ' Only type 10 leaves item 31 enabled.
-                                        ValuesBar.ChangeItem(31, , SubTypeDisplayString(CInt(subtype)), , , True)
+                                        ValuesBar.ChangeItem(31, , GetSubTypeNameFromId(CInt(subtype)), , , True)
                                         Values_GroupsLayOut.Visible = False
                                         GruppiPanel.BackgroundImage = My.Resources.unavailable_icon20x20
                                         GroupBoxGruppi.Enabled = False
@@ -87,7 +87,7 @@ Partial Public Class Values_Control
                                         If Not SubTypeIDList.Contains(subtype) Then
                                             subtype = CheckSumTypeId.BootloaderAndOtherStuff
                                         End If
-                                        ValuesBar.ChangeItem(31, , SubTypeDisplayString(CInt(subtype)), , , False)
+                                        ValuesBar.ChangeItem(31, , GetSubTypeNameFromId(CInt(subtype)), , , False)
                                         Dim notUsed As String() = {}
                                         ' Type 50 replaces the item 30 tooltip with the name and
                                         ' date convention text.
@@ -117,7 +117,7 @@ Partial Public Class Values_Control
                                         If Not SubTypeIDList.Contains(subtype) Then
                                             subtype = CheckSumTypeId.BootloaderAndOtherStuff
                                         End If
-                                        ValuesBar.ChangeItem(31, , SubTypeDisplayString(CInt(subtype)), , , False)
+                                        ValuesBar.ChangeItem(31, , GetSubTypeNameFromId(CInt(subtype)), , , False)
 
                                         GroupBoxGruppi.Enabled = True
                                         ValuesBar.ChangeGroup(2, , False)
@@ -141,12 +141,12 @@ Partial Public Class Values_Control
                                         If Not SubTypeIDList.Contains(subtype) Then
                                             subtype = CheckSumTypeId.BootloaderAndOtherStuff
                                         End If
-                                        ValuesBar.ChangeItem(31, , SubTypeDisplayString(CInt(subtype)), , , False)
+                                        ValuesBar.ChangeItem(31, , GetSubTypeNameFromId(CInt(subtype)), , , False)
 
                                         ' Other types show the integer and inherit-limits state.
                                         ' Inheriting can only be changed in advanced edit.
                                         ValuesBar.ChangeItem(8, , CType(CurrentRecordIsInteger(), Object), , , True)
-                                        ValuesBar.ChangeItem(9, , CurrentRecordInheritsLimits(), , , flag_EditAvanzato)
+                                        ValuesBar.ChangeItem(9, , CurrentRecordInheritsLimits(), , , ModalitaAvanzata)
                                         GroupBoxGruppi.Enabled = True
                                         ValuesBar.ChangeGroup(2, , False)
                                         ValuesBar.ChangeGroup(3, , False)
@@ -163,7 +163,7 @@ Partial Public Class Values_Control
                                                 If CInt(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("NByte")) <> 0 Or CInt(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("NByteSingleValue")) <> 0 Then
                                                     CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("NByte") = 0
                                                     CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("NByteSingleValue") = 0
-                                                    frmDeviceEditor.SetFlagDataSetChanged(True)
+                                                    SetChangedflag(True)
                                                     frmDeviceEditor.CambiaNbyteDaEditoreEsterno()
                                                 End If
 
@@ -211,11 +211,11 @@ Partial Public Class Values_Control
                                 LoadingCore_SetFondoAzzurro("CalibrationValues", Values_Navigator, Nothing, "Var_")
 
 
-                                frmDeviceEditor.SetFlagDataSetChanging(temp1)
+                                SetFlagDataSetChanging(temp1)
 
                                 ' This runs after the changing flag is restored.
                                 VerificaIndirizzoESizePerDatabaseNonELF(CType(Values_Navigator.BindingSource.Current, DataRowView).Row)
-                                If flag_EditAvanzato Then
+                                If ModalitaAvanzata Then
 
                                     ' The IsArray and UseMaxSize columns may be missing from the
                                     ' table. Item 7 is enabled only in advanced edit, with IsArray
@@ -316,7 +316,7 @@ Partial Public Class Values_Control
 
         VerificaModificheGriglia(VALUES_ALL)
 
-        SetFlagDataSetChanged(True)
+        SetChangedflag(True)
 
         ' A checkbox cell applies the whole row and refreshes the tree, while any other cell
         ' recomputes NByte. The test compares the cell's type name as a string.

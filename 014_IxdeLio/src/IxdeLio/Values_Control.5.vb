@@ -128,10 +128,10 @@ Partial Public Class Values_Control
             AbilitaDisabilita_Elementi_DaFiltroRecord()
             ' Validation and CompleteWithDevice appear only in ELF-only mode with validation
             ' available. Add is hidden in ELF-only mode.
-            frmDeviceEditor.Values_Pulsante_validazione.Visible = OnlyELFSections And ValidazioneDisponibile
-            frmDeviceEditor.Values_Pulsante_Aggiungi.Visible = Not OnlyELFSections
-            frmDeviceEditor.Values_Pulsante_CompleteWithDevice.Visible = OnlyELFSections And ValidazioneDisponibile
-            frmDeviceEditor.Values_pulsante_Esporta.Visible = VerificaSePresenzaAlmenoUnParametroConComportamentoEsportaInFile()
+            Values_Pulsante_validazione.Visible = OnlyELFSections And Using_ELF_For_Validation
+            Values_Pulsante_Aggiungi.Visible = Not OnlyELFSections
+            Values_Pulsante_CompleteWithDevice.Visible = OnlyELFSections And Using_ELF_For_Validation
+            Values_pulsante_Esporta.Visible = VerificaSePresenzaAlmenoUnParametroConComportamentoEsportaInFile()
             FiltroCalibrationValuesGroup(VALUES_AvailableGroups)
             VariablesGrid_checkEnabledColumnValue(VALUES_ALL, Me)
             ' Reloads the record after the group filter and enabled column are applied.
@@ -147,12 +147,12 @@ Partial Public Class Values_Control
         ' A non-empty Var_FormulaID selects the formulas tab, otherwise the scalings tab. The
         ' first matching ID moves the navigator there. With no match, the position is left as it
         ' was.
-        If StavamoLavorando Then
+        If StartupModule.ApplicationReady Then
             If Not CurrentRecordUsesFormula() Then
                 frmDeviceEditor.MainTabs.SelectedTab = frmDeviceEditor.MainTabs.TabPages("TabPageScalings")
                 For i As Integer = 0 To GetScalingsControl().ScalingsNavigator.BindingSource.Count - 1
                     Dim Riga As DataRow = DirectCast(GetScalingsControl().ScalingsNavigator.BindingSource.List.Item(i), DataRowView).Row
-                    If CStr(Riga.Item("ID")) = ScalingIDFromRow(Riga, "Var_") Then
+                    If CStr(Riga.Item("ID")) = ScalingIDFromRow(CType(Values_Navigator.BindingSource.Current, DataRowView).Row, "Var_") Then
                         GetScalingsControl().ScalingsNavigator.BindingSource.Position = i
                         Exit For
                     End If
@@ -161,7 +161,7 @@ Partial Public Class Values_Control
                 frmDeviceEditor.TabCalibrationsObjects.SelectedTab = frmDeviceEditor.TabCalibrationsObjects.TabPages("TabPageCalibrationFormulas")
                 For i As Integer = 0 To GetFormulasControl().Formulas_Navigator.BindingSource.Count - 1
                     Dim Riga As DataRow = DirectCast(GetFormulasControl().Formulas_Navigator.BindingSource.List.Item(i), DataRowView).Row
-                    If CStr(Riga.Item("ID")) = FormulaIDFromRow(Riga, "Var_") Then
+                    If CStr(Riga.Item("ID")) = FormulaIDFromRow(CType(Values_Navigator.BindingSource.Current, DataRowView).Row, "Var_") Then
                         GetFormulasControl().Formulas_Navigator.BindingSource.Position = i
                         Exit For
                     End If
@@ -175,7 +175,7 @@ Partial Public Class Values_Control
     End Sub
 
     Private Sub VALUES_ALL_ColumnHeaderMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles VALUES_ALL.ColumnHeaderMouseClick
-        If StavamoLavorando Then
+        If StartupModule.ApplicationReady Then
             If VALUES_ALL.Rows.Count = 0 Then Exit Sub
             Dim MOUSECLICKEDCOL_Index As Integer = e.ColumnIndex  'leggo l'indice della colonna sulla quale ho fatto click
             Dim datapropertyname As String = VALUES_ALL.Columns.Item(MOUSECLICKEDCOL_Index).DataPropertyName
@@ -333,7 +333,7 @@ Partial Public Class Values_Control
                     ColorZeroAndScaledValuesDataGridView(VALUES_ALL)
                     ' The record is reloaded only if some row has the current CalibrationTypeID.
                     If DeviceDataSet.Tables("CalibrationValues").Select("CalibrationTypeID = '" & IDCalibrationTypeID & "'").Length > 0 Then
-                        frmDeviceEditor.CambiaRecordSecco()
+                        CambiaRecordSecco()
                     End If
                 End If
             End If
