@@ -56,6 +56,15 @@ Partial Module DeviceModule
         tDatatable.DefaultView.RowFilter = strSelection
     End Sub
 
+    ''' <summary>The types a calibration value takes (the lists' CalibrationObjectType 01, 06, 10 and 50).</summary>
+    Public ReadOnly Property CalibrationIdTable As DataTable
+        Get
+            Dim tabella As DataTable = Nothing
+            FilterTable("(Type='CalibrationObjectType') AND (ID='01' OR ID='06' OR ID='50' OR ID='10')", tabella)
+            Return tabella
+        End Get
+    End Property
+
     ''' <summary>True commits the device's pending row changes (the panels mark the device changed through SetChangedflag).</summary>
     Public Sub SalvataggioFlagSoloCommit(ByVal commit As Boolean)
         If commit AndAlso DeviceDataSet IsNot Nothing Then DeviceDataSet.AcceptChanges()

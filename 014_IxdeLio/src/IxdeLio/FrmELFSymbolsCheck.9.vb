@@ -223,7 +223,7 @@ Partial Public Class FrmELFSymbolsCheck
                 TYPES_LIST.Visible = True
                 Select Case CurrentTable.TableName
                     Case "CalibrationValues"
-                        FillCombo(DatasetFSC_ECT, TYPES_LIST)
+                        FillCombo(CalibrationIdTable, TYPES_LIST)
                         Dimensionslayout.Visible = False
                     Case Else
                         ' The offered types depend on the byte size of one value: 1-byte and

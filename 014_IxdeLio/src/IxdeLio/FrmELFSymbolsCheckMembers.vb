@@ -4,15 +4,6 @@ Partial Public Class FrmELFSymbolsCheck
     ''' <summary>The type lists the form offers for each table (the menu file's CalibrationObjectType rows, FilterTable).</summary>
     Private DatasetFSC, PD1_DS, DatasetFSC_MAP, DatasetFSC_CUB As DataTable
 
-    ''' <summary>The types of a calibration value: the ID list of the values (01, 06, 10, 50).</summary>
-    Private ReadOnly Property DatasetFSC_ECT As DataTable
-        Get
-            Dim tabella As DataTable = Nothing
-            FilterTable("(Type='CalibrationObjectType') AND (ID='01' OR ID='06' OR ID='50' OR ID='10')", tabella)
-            Return tabella
-        End Get
-    End Property
-
     ''' <summary>The size in bytes of one element of the shown variable, which the portion slider steps by.</summary>
     Private NbyteSingleValueG As Integer
 

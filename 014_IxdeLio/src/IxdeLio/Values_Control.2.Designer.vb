@@ -23,10 +23,10 @@ Partial Class Values_Control
         'Chiamata richiesta da Progettazione Windows Form.
         InitializeComponent()
 
-        VALUES_ALL.RowTemplate.Height = ROW_HEIGHT
+        VALUES_ALL.RowTemplate.Height = AltezzaRigaDgv
 
-        AddHandler RICERCATO_Value.Control.PreviewKeyDown, AddressOf RICERCATO_Value_Control_PreviewKeyDown
-        RICERCATO_Value.ToolTipText = UnitInputSpecString
+        AddHandler RICERCATO_Value.Control.PreviewKeyDown, AddressOf SearchText_PreviewKeyDown
+        RICERCATO_Value.ToolTipText = SearchToolTipText
         InitSearchControl(Me)
 
         Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, frmDeviceEditor.Name, True)
@@ -46,7 +46,7 @@ Partial Class Values_Control
 
         Dim i As Integer
 
-        For Each Riga As DataRow In Guest.DefaultView.ToTable.Rows
+        For Each Riga As DataRow In CalibrationIdTable.DefaultView.ToTable.Rows
             TypeNameList.Add(Riga("L" & Trim(Str(SharedVars.extern_Selected_Language))))
             TypeIDList.Add(Riga("ID"))
         Next
@@ -117,9 +117,9 @@ Partial Class Values_Control
         customScalingOrFormula.Name = "Var_ScalingID"
         customScalingOrFormula.ScalingFormula_Name.Font = New Font(customScalingOrFormula.ScalingFormula_Name.Font.FontFamily, customScalingOrFormula.ScalingFormula_Name.Font.Size * ValuesBar.FontScale)
         customScalingOrFormula.ScalingFormula_Name.Text = ScalingName
-        GetToolTip.SetToolTip(customScalingOrFormula.EditScalingOrFormula, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_GO_TO_SCALING_FORMULA", Nothing))
-        GetToolTip.SetToolTip(customScalingOrFormula.SelectScaling, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_SCALING_LIST", Nothing))
-        GetToolTip.SetToolTip(customScalingOrFormula.SelectFormula, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_FORMULA_LIST", Nothing))
+        ToolTip1.SetToolTip(customScalingOrFormula.EditScalingOrFormula, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_GO_TO_SCALING_FORMULA", Nothing))
+        ToolTip1.SetToolTip(customScalingOrFormula.SelectScaling, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_SCALING_LIST", Nothing))
+        ToolTip1.SetToolTip(customScalingOrFormula.SelectFormula, GetLangItem("frmDeviceEditor", "BUTTON_COMMON_FORMULA_LIST", Nothing))
 
         tmpPropertyItems.Add(20, New propertyItem("Var_ScalingOrFormulaID", GetLangItem("frmDeviceEditor", "LABEL_CH_SCALINGID", Nothing), PROPERTYCONTROL_ITEMTYPE.CUSTOM, customScalingOrFormula, Nothing, Nothing, True, True))
 
@@ -150,7 +150,7 @@ Partial Class Values_Control
         tmpPropertyGroups.Add(7, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NOTESGROUP", Nothing), tmpPropertyItems, True, True))
         ValuesBar.AddGroups(tmpPropertyGroups)
 
-        AddHandler ValuesBar.SomethingHasHappened, AddressOf ASAPBar_SomethingHasHappened
+        AddHandler ValuesBar.SomethingHasHappened, AddressOf PropertyControl1_PropertyChanged
     End Sub
 
 

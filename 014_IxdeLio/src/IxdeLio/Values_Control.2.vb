@@ -42,15 +42,15 @@ Partial Public Class Values_Control
         color = SystemColors.WindowText
         Modified = False
         aggiornaListaGruppi = False
-        If DatabaseLogin.OldReadOnly Then Exit Sub
-        If MainFormWrapper.xConnected Then
+        If Not ModificaAbilitata Then Exit Sub
+        If StartupModule.ApplicationReady Then
             If propertyItem.Name <> "" And propertyItem.Enabled Then
                 Select Case propertyItem.PropertyItemType
                     Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.COMBOBOX
                         Select Case propertyItem.Name
                             Case ("Notes")
                                 Dim NewValue As String = CType(eventValue, String)
-                                If Not CalibrationValueProxy.LeggiENotificaCampoCliccatoSeCambiato(CType(Values_Navigator.BindingSource.Current, DataRowView).Row, propertyItem.Name, NewValue, True, color, aggiornaListaGruppi, False, False) Then
+                                If Not InserisciValoreNelRecord(CType(Values_Navigator.BindingSource.Current, DataRowView).Row, propertyItem.Name, NewValue, True, color, aggiornaListaGruppi, False, False) Then
 
                                 Else
                                     Modified = True
@@ -69,14 +69,14 @@ Partial Public Class Values_Control
                                         Dim ScID As String
                                         ScID = CalneZa.StringModule.StringaNonNull(CType(Values_Navigator.BindingSource.Current, DataRowView).Row, "Var_ScalingID")
 
-                                        If CalibrationValueProxy.SelezionaScalingID(ScID) Then
+                                        If SelezionaScalings_Code(ScID) Then
                                             ' Picking a scaling clears the formula ID before the
                                             ' scaling ID is written, even if that write is then
                                             ' refused. Picking a formula does not clear the
                                             ' scaling ID.
                                             CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("Var_FormulaID") = ""
-                                            If CalibrationValueProxy.LeggiENotificaCampoCliccatoSeCambiato(CType(Values_Navigator.BindingSource.Current, DataRowView).Row, "Var_ScalingID", ScID, True, color, aggiornaListaGruppi, False, False) Then
-                                                CalibrationValueProxy.PuntaERiempiTutteLeColonneTextBoxDellaGriglia_NEWREV(CType(Values_Navigator.BindingSource.Current, DataRowView).Row)
+                                            If InserisciValoreNelRecord(CType(Values_Navigator.BindingSource.Current, DataRowView).Row, "Var_ScalingID", ScID, True, color, aggiornaListaGruppi, False, False) Then
+                                                UpdateValuesBarFromCurrentRecord()
 
                                                 Modified = True
                                             End If
@@ -89,9 +89,9 @@ Partial Public Class Values_Control
                                         Dim ScID As String
                                         ScID = CalneZa.StringModule.StringaNonNull(CType(Values_Navigator.BindingSource.Current, DataRowView).Row, "Var_FormulaID")
 
-                                        If CalibrationValueProxy.SelezionaFormulaID(ScID) Then
-                                            If CalibrationValueProxy.LeggiENotificaCampoCliccatoSeCambiato(CType(Values_Navigator.BindingSource.Current, DataRowView).Row, "Var_FormulaID", ScID, True, color, aggiornaListaGruppi, False, False) Then
-                                                CalibrationValueProxy.PuntaERiempiTutteLeColonneTextBoxDellaGriglia_NEWREV(CType(Values_Navigator.BindingSource.Current, DataRowView).Row)
+                                        If SelezionaFormula_Code(ScID) Then
+                                            If InserisciValoreNelRecord(CType(Values_Navigator.BindingSource.Current, DataRowView).Row, "Var_FormulaID", ScID, True, color, aggiornaListaGruppi, False, False) Then
+                                                UpdateValuesBarFromCurrentRecord()
 
                                                 Modified = True
                                             End If
@@ -108,8 +108,8 @@ Partial Public Class Values_Control
                             Case ("Type")
                                 ' Nothing happens when the chosen code already matches the row's
                                 ' Type.
-                                Dim InputTypeCodeNumber As Integer = Me.CambiaEClasseEConvertiTypeCodeNumber(CStr(eventValue))
-                                Dim Il_TypeCodeNumber As Integer = CalibrationValueProxy.Leggi_Il_TypeCodeNumber(CType(Values_Navigator.BindingSource.Current, DataRowView).Row)
+                                Dim InputTypeCodeNumber As Integer = GetTypeIdFromName(CStr(eventValue))
+                                Dim Il_TypeCodeNumber As Integer = Leggi_Il_TypeCodeNumber(CType(Values_Navigator.BindingSource.Current, DataRowView).Row)
                                 If Not InputTypeCodeNumber = Il_TypeCodeNumber Then
                                     Dim newToolTip As String = ""
                                     Dim requestedTypeCodeNumber As Integer = InputTypeCodeNumber
@@ -125,8 +125,8 @@ Partial Public Class Values_Control
                                     Modified = True
                                 End If
                             Case ("SubType")
-                                Dim InputSubTypeCodeNumber As Integer = Me.CambiaEClasseEConvertiSubTypeCodeNumber(CStr(eventValue))
-                                Dim actualSubTypeCodeNumber As Integer = CalibrationValueProxy.Leggi_Il_SubTypeCodeNumber(CType(Values_Navigator.BindingSource.Current, DataRowView).Row)
+                                Dim InputSubTypeCodeNumber As Integer = GetSubTypeIdFromName(CStr(eventValue))
+                                Dim actualSubTypeCodeNumber As Integer = Leggi_Il_SubTypeCodeNumber(CType(Values_Navigator.BindingSource.Current, DataRowView).Row)
                                 If Not InputSubTypeCodeNumber = actualSubTypeCodeNumber Then
                                     Try
                                         ' The raw row value is compared again before writing. Any
@@ -158,7 +158,7 @@ Partial Public Class Values_Control
                                 ' it as "1.5".
                                 TextBoxValue = InternalValue.ToString("R").Replace(",", ".")
                         End Select
-                        If CalibrationValueProxy.LeggiENotificaCampoCliccatoSeCambiato(CType(Values_Navigator.BindingSource.Current, DataRowView).Row, propertyItem.Name, TextBoxValue, True, color, aggiornaListaGruppi, False, False) Then
+                        If InserisciValoreNelRecord(CType(Values_Navigator.BindingSource.Current, DataRowView).Row, propertyItem.Name, TextBoxValue, True, color, aggiornaListaGruppi, False, False) Then
 
                             Modified = True
                             ' The min/max recalculation and colouring run only when the row
@@ -208,7 +208,7 @@ Partial Public Class Values_Control
                 If Modified Then
                     Me.VerificaIndirizzoESizePerDatabaseNonELF(CType(Values_Navigator.BindingSource.Current, DataRowView).Row)
                     VerificaNByteSingleCalibrationValue(CType(Values_Navigator.BindingSource.Current, DataRowView).Row)
-                    CalibrationValueProxy.PuntaERiempiTutteLeColonneTextBoxDellaGriglia_NEWREV(CType(Values_Navigator.BindingSource.Current, DataRowView).Row)
+                    UpdateValuesBarFromCurrentRecord()
                     CambiaRecordSecco()
                 End If
             End If
@@ -222,7 +222,7 @@ Partial Public Class Values_Control
     ''' </summary>
     Public Sub VALUES_TYPES_LIST_SelectedIndexChanged_code(ByVal requestedTypeCodeNumber As Integer, ByRef acceptedTypeCodeNumber As Integer, ByRef newToolTip As String)
         acceptedTypeCodeNumber = requestedTypeCodeNumber
-        If MainFormWrapper.xConnected Then
+        If StartupModule.ApplicationReady Then
             Try
                 If requestedTypeCodeNumber > 0 Then
                     Dim cvRow As DataRow = CType(Values_Navigator.BindingSource.List(Values_Navigator.BindingSource.Position), DataRowView).Row
@@ -267,7 +267,7 @@ Partial Public Class Values_Control
                         ' before the edit begins.
                         cvRow.BeginEdit()
                         cvRow("Type") = requestedTypeCodeNumber
-                        CalibrationValueProxy.PuntaERiempiTutteLeColonneTextBoxDellaGriglia_NEWREV(cvRow)
+                        UpdateValuesBarFromCurrentRecord()
                         CalibrationValueProxy.UTIL070_Azz_Var_Ridotte_da_Riga_Su_BindingSource(cvRow)
                         CalibrationValueProxy.CambiaScalingOSoloDecimalsSEPotenzaDello10PassaA123ETroncamentoNELLARIGA(cvRow)
                         cvRow.EndEdit()
@@ -300,7 +300,7 @@ Partial Public Class Values_Control
                 Dim IL_GruppoAttivo As String = CStr(Values_Groups.Rows(Values_Groups.SelectedCells(0).RowIndex).Cells("ID").Value)
 
 
-                MainFormWrapper.ModificaLinkGruppo(Values_Navigator, Values_Groups, "", IL_GruppoAttivo)
+                ModifyVarGroupLink(Values_Navigator, Values_Groups, "", IL_GruppoAttivo)
                 ' The button's state is recomputed from selected rows, not selected cells.
                 VALUES_eliminaLinkAGruppo.Enabled = Values_Groups.SelectedRows.Count > 0
                 SetAllColumnTypeModifiedToDefault(VALUES_ALL)
@@ -330,7 +330,7 @@ Partial Public Class Values_Control
 
                     ComunicaAValuesAll_COMMIT_IN_MODIFY(VALUES_ALL)
 
-                    MainFormWrapper.ModificaLinkGruppo(Values_Navigator, Values_Groups, QueryLibero, "")
+                    ModifyVarGroupLink(Values_Navigator, Values_Groups, QueryLibero, "")
                     VALUES_eliminaLinkAGruppo.Enabled = Values_Groups.SelectedRows.Count > 0
                     SetAllColumnTypeModifiedToDefault(VALUES_ALL)
 
@@ -354,7 +354,7 @@ Partial Public Class Values_Control
     ''' The record is refreshed only while connected.
     ''' </summary>
     Private Sub Values_Navigator_Text_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Values_Navigator_Text.TextChanged
-        If MainFormWrapper.xConnected Then
+        If StartupModule.ApplicationReady Then
             CambiaRecordSecco()
         End If
     End Sub
@@ -485,7 +485,7 @@ Partial Public Class Values_Control
                     ' The main control refreshes its record only when values of this calibration
                     ' type remain.
                     If DeviceDataSet.Tables("CalibrationValues").Select("CalibrationTypeID = '" & CurrentCalibrationTypeID & "'").Length > 0 Then
-                        MainFormWrapper.MainUserControlRef().CambiaRecordSecco()
+                        CambiaRecordSecco()
                     End If
                     SetLayoutNeeded()
                 End If

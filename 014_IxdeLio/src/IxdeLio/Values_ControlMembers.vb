@@ -23,5 +23,21 @@ Partial Public Class Values_Control
         Return StringaNonNull(riga, prefisso & "FormulaID")
     End Function
 
+    ''' <summary>The type code of a record of the values (its Type column).</summary>
+    Private Function Leggi_Il_TypeCodeNumber(ByVal riga As DataRow) As Integer
+        Return CInt(riga("Type"))
+    End Function
+
+    ''' <summary>The checksum subtype of a record of the values (its SubType column).</summary>
+    Private Function Leggi_Il_SubTypeCodeNumber(ByVal riga As DataRow) As Integer
+        Return CInt(riga("SubType"))
+    End Function
+
+    ''' <summary>The grid's cell being edited committed into its record.</summary>
+    Private Sub ComunicaAValuesAll_COMMIT_IN_MODIFY(ByVal griglia As DataGridView)
+        If griglia.IsCurrentCellDirty Then griglia.CommitEdit(DataGridViewDataErrorContexts.Commit)
+        griglia.EndEdit()
+    End Sub
+
 End Class
 End Namespace
