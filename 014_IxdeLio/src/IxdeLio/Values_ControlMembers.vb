@@ -1,0 +1,43 @@
+Imports CalneZa.StringModule
+
+Namespace IxdeLio
+Partial Public Class Values_Control
+
+    ''' <summary>Set while the panel rewrites its fields from the current record: the record's own change events wait.</summary>
+    Private flag_dataSetChanging As Boolean
+
+    ''' <summary>Sets the flag above and gives back its value before.</summary>
+    Private Function SetFlagDataSetChanging(ByVal valore As Boolean) As Boolean
+        Dim prima As Boolean = flag_dataSetChanging
+        flag_dataSetChanging = valore
+        Return prima
+    End Function
+
+    ''' <summary>The scaling ID of a record of the values (its column prefisso &amp; ScalingID).</summary>
+    Private Function ScalingIDFromRow(ByVal riga As DataRow, ByVal prefisso As String) As String
+        Return StringaNonNull(riga, prefisso & "ScalingID")
+    End Function
+
+    ''' <summary>The formula ID of a record of the values (its column prefisso &amp; FormulaID).</summary>
+    Private Function FormulaIDFromRow(ByVal riga As DataRow, ByVal prefisso As String) As String
+        Return StringaNonNull(riga, prefisso & "FormulaID")
+    End Function
+
+    ''' <summary>The type code of a record of the values (its Type column).</summary>
+    Private Function Leggi_Il_TypeCodeNumber(ByVal riga As DataRow) As Integer
+        Return CInt(riga("Type"))
+    End Function
+
+    ''' <summary>The checksum subtype of a record of the values (its SubType column).</summary>
+    Private Function Leggi_Il_SubTypeCodeNumber(ByVal riga As DataRow) As Integer
+        Return CInt(riga("SubType"))
+    End Function
+
+    ''' <summary>The grid's cell being edited committed into its record.</summary>
+    Private Sub ComunicaAValuesAll_COMMIT_IN_MODIFY(ByVal griglia As DataGridView)
+        If griglia.IsCurrentCellDirty Then griglia.CommitEdit(DataGridViewDataErrorContexts.Commit)
+        griglia.EndEdit()
+    End Sub
+
+End Class
+End Namespace
