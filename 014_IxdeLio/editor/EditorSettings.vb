@@ -1,0 +1,62 @@
+Imports System.IO
+
+' The window's file set only (EDITOR_WINDOW, see IxdeLio2.vbproj).
+#If EDITOR_WINDOW Then
+Namespace IxdeLio
+''' <summary>
+''' The editor's own settings kept between runs (its window writes them when it closes) and the request to
+''' end the editor, which a kept-open device clears.
+''' </summary>
+Module AppSettings
+
+    Public ExitRequested As Boolean
+
+    Public SettingsData As New DataSet("IxdeLio2Settings")
+
+    ''' <summary>The device-database interface the settings file is written through.</summary>
+    Public ReadOnly Property SettingsFolder As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface
+        Get
+            Return SharedVars.MyRemotableDatabaseManagementInterfaceObj
+        End Get
+    End Property
+
+    Public Function GetSettingsFileName() As String
+        Dim folder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "IxdeLio")
+        Directory.CreateDirectory(folder)
+        Return Path.Combine(folder, "IxdeLio2Settings.xml")
+    End Function
+
+End Module
+
+''' <summary>The editor's state as its window's handlers set it: the window open, the ELF being read, the line connected.</summary>
+Module EditorControl
+
+    Public DeviceEditorOpen As Boolean
+    Public ReadElfActive As Boolean
+    Public Connected As Boolean
+
+    Public Sub SetDeviceEditorOpen(ByVal open As Boolean)
+        DeviceEditorOpen = open
+    End Sub
+
+    ''' <summary>After a bit-rate change the device's save state follows it (the generation is the device's next save).</summary>
+    Public Sub UpdateGenerationStartStop()
+        fCLw40Oveky4EmgcmsmN.frmDeviceEditor.MakeSaveButtonsAvailable(False)
+    End Sub
+
+    Public Sub setConnected(ByVal value As Boolean)
+        Connected = value
+    End Sub
+
+End Module
+
+''' <summary>The device list, in the process that started the editor: it reads the list again when the editor ends with ReloadList.</summary>
+Module DeviceExplorer
+
+    Public Sub RefreshDeviceList()
+        EditorExitCode = DorroLio.IxdeLioExitCode.ReloadList
+    End Sub
+
+End Module
+End Namespace
+#End If
