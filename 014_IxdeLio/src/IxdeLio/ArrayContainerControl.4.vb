@@ -228,10 +228,10 @@ Partial Public Class ArrayContainerControl
                                         ' the table needs a VarNameL and a DescL column for each
                                         ' language in use.
                                         ArrayBar.ChangeItem(15, Nothing, _
-                                         CalneZa.StringModule.StringaNonNull(CType(MyNavigator.BindingSource.Current, DataRowView).Row, "VarNameL" & Newlanguageiso), _
+                                         CalneZa.StringModule.StringaNonNull(CType(MyNavigator.BindingSource.Current, DataRowView).Row, "VarNameL" & SharedVars.extern_Selected_Language), _
                                                             Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
                                         ArrayBar.ChangeItem(16, Nothing, _
-                                                             CalneZa.StringModule.StringaNonNull(CType(MyNavigator.BindingSource.Current, DataRowView).Row, "DescL" & Newlanguageiso), _
+                                                             CalneZa.StringModule.StringaNonNull(CType(MyNavigator.BindingSource.Current, DataRowView).Row, "DescL" & SharedVars.extern_Selected_Language), _
                                                             Nothing, Nothing, _
                                                             Nothing, Nothing, Nothing, _
                                                             Double.NaN, Double.NaN, Nothing)
@@ -483,7 +483,7 @@ Partial Public Class ArrayContainerControl
             Filtro = Filtro.PadLeft(2, "0"c)
 
             ArrayBar.ChangeItem(30, Nothing, _
-                                GetTypeDescription(CInt(Filtro)), _
+                                get_name_type(CInt(Filtro)), _
                                 Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
         End If
     End Sub

@@ -18,9 +18,9 @@ Partial Class ArrayContainerControl
         Visible = False
         ARRAY_ALL.RowTemplate.Height = AltezzaRigaDgv            'Altezza riga
 
-        ' Keys pressed in the search box go to the same handler as the grid.
-        AddHandler RICERCATO_Array.Control.PreviewKeyDown, AddressOf DGV_KeyDown
-        RICERCATO_Array.ToolTipText = frmDeviceEditor_TOOLTIP_GO_SEARCH
+        ' Enter in the search box reaches its KeyDown (the search).
+        AddHandler RICERCATO_Array.Control.PreviewKeyDown, AddressOf SearchText_PreviewKeyDown
+        RICERCATO_Array.ToolTipText = SearchToolTipText
 
         ' The order of Add sets the index: 0 ExclamationMark, 1 Wrong, 2 Good. Reordering changes
         ' which icon an index shows.
@@ -32,7 +32,7 @@ Partial Class ArrayContainerControl
 
         InizializzaDgv(Me)                                            'Inizializza il datagrid delle variabili e imposta i default per le colonne
 
-        Carico_lingua_form(cpL, FILES_LANGUAGE_DEVICE_EDITOR, Me, "frmDeviceEditor", True)
+        Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, "frmDeviceEditor", True)
 
         MainBand.Tooltip = GetLangItem("frmDeviceEditor", "LABEL_CH_PROPERTYMAINBAND", Nothing)
 
@@ -79,9 +79,9 @@ Partial Class ArrayContainerControl
         ' The column name follows the current language number: Str gives a leading space for
         ' non-negative numbers and Trim removes it, so Lingua = 2 reads and writes column
         ' "VarNameL2".
-        NameProps.Add(15, New ValnoTix.Types.propertyItem("VarNameL" & Trim(Str(Lingua)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT))
+        NameProps.Add(15, New ValnoTix.Types.propertyItem("VarNameL" & Trim(Str(SharedVars.extern_Selected_Language)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT))
 
-        NameProps.Add(16, New ValnoTix.Types.propertyItem("DescL" & Trim(Str(Lingua)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT))
+        NameProps.Add(16, New ValnoTix.Types.propertyItem("DescL" & Trim(Str(SharedVars.extern_Selected_Language)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT))
 
         NameProps.Add(17, New ValnoTix.Types.propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, "", Nothing, Asap3Abilitato, Asap3Abilitato, ArrayBar.EnabledControlForeColor, Nothing))
 
@@ -152,16 +152,16 @@ Partial Class ArrayContainerControl
                             Select Case item.Name
                                 Case "Notes"
                                     ' Notes is the only long-text item written back.
-                                    ' AggiornaCampoStringa returns True only when the stored text
-                                    ' changed.
-                                    If AggiornaCampoStringa(CType(MyNavigator.BindingSource.Current, DataRowView).Row, item.Name, CStr(ValueToSend), True, BarColor, ResetColor, False, False) Then
+                                    ' InserisciValoreNelRecord returns True when the text is
+                                    ' taken (written when it differs).
+                                    If InserisciValoreNelRecord(CType(MyNavigator.BindingSource.Current, DataRowView).Row, item.Name, CStr(ValueToSend), True, BarColor, ResetColor, False, False) Then
                                         ProjectChange = True
                                     End If
                             End Select
                         Case PROPERTYCONTROL_ITEMTYPE.COMBOBOX
                             Select Case item.Name
                                 Case "Type"
-                                    Dim newID As Integer = TypeListbox_TO_ID(CStr(ValueToSend))
+                                    Dim newID As Integer = get_ID_type(CStr(ValueToSend))
                                     Dim OldID As Integer = GetIDType_DataRow(CType(MyNavigator.BindingSource.Current, DataRowView).Row)
                                     ' Picking the type already stored does nothing and does not
                                     ' mark the project changed.
@@ -183,7 +183,7 @@ Partial Class ArrayContainerControl
 
                             Dim NewString As String = CStr(ValueToSend)
                             ' The bar shows the new string only when the record accepted a change.
-                            If AggiornaCampoStringa(CType(MyNavigator.BindingSource.Current, DataRowView).Row, item.Name, NewString, True, BarColor, ResetColor, False, False) Then
+                            If InserisciValoreNelRecord(CType(MyNavigator.BindingSource.Current, DataRowView).Row, item.Name, NewString, True, BarColor, ResetColor, False, False) Then
                                 'stringa cambiata
                                 ArrayBar.ChangeItem(itemId, Nothing, NewString, Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
                                 ProjectChange = True

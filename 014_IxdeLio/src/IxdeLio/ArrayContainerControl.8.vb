@@ -222,7 +222,7 @@ Partial Public Class ArrayContainerControl
 
             ' The Count column is looked up in the table named by NomeTabella, not in the shared
             ' row's own table, so NomeTabella must be set before this runs.
-            If arraytableadapter.Tables(NomeTabella).Columns.Contains("BreakPoint1_Count") Then V_Control.BpBar.ChangeItem(91, , CStr(V_Control.righessecondiviso(0).Item("BreakPoint1_Count")))
+            If DeviceDataSet.Tables(NomeTabella).Columns.Contains("BreakPoint1_Count") Then V_Control.BpBar.ChangeItem(91, , CStr(V_Control.righessecondiviso(0).Item("BreakPoint1_Count")))
             ' Modifiche per gestione assi mixati 21/01/2013
             RecuperaValoriAssiMixati(riga, prefisso)
         Else
