@@ -272,7 +272,7 @@ Partial Public Class ArrayContainerControl
 
         ' The search runs only on Enter, not on every keystroke.
         If e.KeyCode = Keys.Enter Then
-            CercaNelNavigator(CType(RICERCATO_Array, System.Windows.Forms.ToolStripTextBox).Text, MyNavigator)
+            GeneralControlFind(CType(RICERCATO_Array, System.Windows.Forms.ToolStripTextBox).Text, MyNavigator)
         End If
 
     End Sub

@@ -101,5 +101,22 @@ Partial Module CommonModule1
         Return SelezionaIDDaLista("Increments", "BUTTON_COMMON_INCREMENT_LIST", id)
     End Function
 
+
+    ''' <summary>An empty field of the row (DBNull) takes its column's default, else 0, False or an empty text.</summary>
+    Public Sub RiempiCampiVuoti(ByVal riga As DataRow)
+        For Each colonna As DataColumn In riga.Table.Columns
+            If Not IsDBNull(riga(colonna)) OrElse colonna.ReadOnly Then Continue For
+            If Not IsDBNull(colonna.DefaultValue) Then
+                riga(colonna) = colonna.DefaultValue
+            ElseIf colonna.DataType Is GetType(String) Then
+                riga(colonna) = ""
+            ElseIf colonna.DataType Is GetType(Boolean) Then
+                riga(colonna) = False
+            ElseIf colonna.DataType.IsPrimitive OrElse colonna.DataType Is GetType(Decimal) Then
+                riga(colonna) = Convert.ChangeType(0, colonna.DataType)
+            End If
+        Next
+    End Sub
+
 End Module
 End Namespace

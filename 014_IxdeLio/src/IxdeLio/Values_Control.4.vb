@@ -201,7 +201,7 @@ Partial Public Class Values_Control
 
                                 ' Groups are loaded for the new record before the delete-link
                                 ' button state is set from the selection.
-                                CaricaGruppi(Values_Navigator, Values_Groups)
+                                ModifyVarGroupLink(Values_Navigator, Values_Groups, "", "")
 
                                 ' This is the same rule as in Values_Groups_SelectionChanged,
                                 ' applied once after the groups are reloaded.
@@ -341,7 +341,7 @@ Partial Public Class Values_Control
 
     Private Sub RICERCATO_Value_KeyDown(ByVal e As Object, ByVal m As System.Windows.Forms.KeyEventArgs) Handles RICERCATO_Value.KeyDown
         If m.KeyCode = Keys.Enter Then
-            CercaRecord(RICERCATO_Value.Text, Values_Navigator)
+            GeneralControlFind(RICERCATO_Value.Text, Values_Navigator)
         End If
     End Sub
 

@@ -39,5 +39,19 @@ Partial Public Class Values_Control
         griglia.EndEdit()
     End Sub
 
+    ''' <summary>
+    ''' A new record of the table for the current calibration type (each field its default), made current; the device is
+    ''' marked changed.
+    ''' </summary>
+    Private Sub AggiungiRecord(ByVal nomeTabella As String)
+        Dim riga As DataRow = DeviceDataSet.Tables(nomeTabella).NewRow
+        RiempiCampiVuoti(riga)
+        If riga.Table.Columns.Contains("CalibrationTypeID") Then riga("CalibrationTypeID") = CurrentCalibrationTypeID
+        DeviceDataSet.Tables(nomeTabella).Rows.Add(riga)
+        Values_Navigator.BindingSource.Position = Values_Navigator.BindingSource.Count - 1
+        SetChangedflag(True)
+        CambiaRecordSecco()
+    End Sub
+
 End Class
 End Namespace
