@@ -50,10 +50,7 @@ Partial Public Class ArrayContainerControl
             MsgStr(0) = CStr(elenco.Count)
 
             ' DefaultButton2 makes No the default, so pressing Enter does not delete anything.
-            If SCSE_MessageBox(ML_ConstantModule.MessageForm,
-                               ML_ConstantModule.MessageSection,
-                               MessageIcons.Question,
-                               MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 3, MsgStr) = MsgBoxResult.Yes Then
+            If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 3, MsgStr) = MsgBoxResult.Yes Then
 
 
                 ' The tooltip state is saved here and restored after the deletion.
@@ -91,7 +88,7 @@ Partial Public Class ArrayContainerControl
 
 
                 Call GCSE_ChangeCurrentToolTip(stato)
-                Call ChangeCurrentValue(True)
+                Call SetChangedflag(True)
                 Call Aggiorna_Contenuto_Database()
 
                 BindArrayGroups(Me, DeviceDataSet.Tables(NomeTabella).Select("CalibrationTypeID='" & _
@@ -237,7 +234,7 @@ Partial Public Class ArrayContainerControl
         If FunctionModule.EditModeOff Then Exit Sub
 
         CancellaEventualeCellaCorrenteGriglia(ARRAY_ALL)
-        ChangeCurrentValue(True) 'Inserimento dell'instruzione 07/08/06
+        SetChangedflag(True) 'Inserimento dell'instruzione 07/08/06
 
         ' The type is matched by exact class name, so a subclass of DataGridViewCheckBoxCell falls
         ' to the Else branch.
@@ -363,10 +360,7 @@ Partial Public Class ArrayContainerControl
 
         ReDim msgStr(0)
         msgStr(0) = ARRAY_ALL.Columns(i).HeaderText
-        mess = SCSE_MessageBox(ML_ConstantModule.MessageForm, _
-                                ML_ConstantModule.MessageSection, _
-                                MessageIcons.Question, _
-                                MsgBoxStyle.YesNo, 5, msgStr)
+        mess = Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 5, msgStr)
 
         If mess = MsgBoxResult.No Then Exit Sub
 
@@ -388,7 +382,7 @@ Partial Public Class ArrayContainerControl
         CopyTables(appoggio, DeviceDataSet.Tables(NomeTabella), "")
 
 
-        Call ChangeCurrentValue(True)
+        Call SetChangedflag(True)
 
         ' AcceptChanges stops the copied-back rows from being treated as newly added.
         DeviceDataSet.Tables(NomeTabella).AcceptChanges()
@@ -525,7 +519,7 @@ Partial Public Class ArrayContainerControl
             ' refreshed only when the flag actually changes.
             If CBool(CType(MyNavigator.BindingSource.Current, DataRowView).Row("Exportable")) Then
                 CType(MyNavigator.BindingSource.Current, DataRowView).Row("Exportable") = False
-                Call ChangeCurrentValue(True)
+                Call SetChangedflag(True)
                 Call Aggiorna_Contenuto_Database()
             End If
             ' Item 60 shows the Exportable value. The sixth argument is False for formula arrays

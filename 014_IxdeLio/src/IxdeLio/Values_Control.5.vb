@@ -332,7 +332,7 @@ Partial Public Class Values_Control
                     VALUES_ALL.Visible = True
                     ColorZeroAndScaledValuesDataGridView(VALUES_ALL)
                     ' The record is reloaded only if some row has the current CalibrationTypeID.
-                    If DeviceDataSet.Tables("CalibrationValues").Select("CalibrationTypeID = '" & IDCalibrationTypeID & "'").Length > 0 Then
+                    If DeviceDataSet.Tables("CalibrationValues").Select("CalibrationTypeID = '" & CurrentCalibrationTypeID & "'").Length > 0 Then
                         CambiaRecordSecco()
                     End If
                 End If
