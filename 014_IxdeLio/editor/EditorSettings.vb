@@ -58,5 +58,16 @@ Module DeviceExplorer
     End Sub
 
 End Module
+''' <summary>What the device's ELFData row says of how its ELF is read.</summary>
+Module ElfData
+
+    ''' <summary>Whether the ELF's array elements are read as one array (ELFData's ArrayGrouping; False when the device does not say).</summary>
+    Public Function GetElfCache(ByVal device As DataSet) As Boolean
+        Dim elf As DataTable = device.Tables("ELFData")
+        If Not elf.Columns.Contains("ArrayGrouping") OrElse elf.Rows.Count = 0 OrElse IsDBNull(elf.Rows(0)("ArrayGrouping")) Then Return False
+        Return CBool(elf.Rows(0)("ArrayGrouping"))
+    End Function
+
+End Module
 End Namespace
 #End If

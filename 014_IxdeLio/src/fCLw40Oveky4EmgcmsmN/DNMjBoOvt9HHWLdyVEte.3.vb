@@ -102,7 +102,7 @@ Partial Friend Class frmDeviceEditor
         'Caricamento classe elf 
         Dim ErrorString As String = ""
         Dim ErrorNumber As Long
-        Dim resultBool As Boolean = ElfClassObject.LoadElfForValidation(EnableAutomaticValidation, [ELFName], ExcludedPrefixesList(), useIncludedAddresses.Checked, ParseIncludedAddressRanges(False), GetElfInfo(DeviceDataSet), "", 0, ErrorString, ErrorNumber)
+        Dim resultBool As Boolean = ElfClassObject.LoadElfForValidation(EnableAutomaticValidation, [ELFName], ExcludedPrefixesList(), useIncludedAddresses.Checked, ParseIncludedAddressRanges(False), ElfData.GetElfCache(DeviceDataSet), "", 0, ErrorString, ErrorNumber)
         Dim UnitIndexAggiornato As Boolean
 
         If resultBool Then

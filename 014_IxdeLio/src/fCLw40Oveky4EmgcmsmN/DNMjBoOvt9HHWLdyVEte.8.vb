@@ -104,7 +104,7 @@ Namespace fCLw40Oveky4EmgcmsmN
                     End If
             End Select
             ' Pass False to refresh the colours without enabling the Apply button.
-            If e Then ActivateApplyButton()
+            If e Then MakeSaveButtonsAvailable(False)
 
         End Sub
 
@@ -162,11 +162,11 @@ Namespace fCLw40Oveky4EmgcmsmN
 
 #Region "GRAFICA"
         Private Sub CANFRAMEFORMATLIST_APP_SelectedIndexChanged(ByVal e As Object, ByVal m As EventArgs) Handles CANFRAMEFORMATLIST_APP.SelectedIndexChanged
-            AggiornaProtocollo()
+            cGAOwyf7nVF()
         End Sub
 
         Private Sub CANFRAMEFORMATLIST_KER_SelectedIndexChanged(ByVal e As Object, ByVal m As EventArgs) Handles CANFRAMEFORMATLIST_KER.SelectedIndexChanged
-            AggiornaProtocolloKernel()
+            CjpOw7kfb09()
         End Sub
 
         Private Sub ASAP2ToolStripMenuItem_Click(ByVal e As Object, ByVal m As EventArgs) Handles ASAP2ToolStripMenuItem.Click
@@ -198,7 +198,7 @@ Namespace fCLw40Oveky4EmgcmsmN
             Visible = True
             Enabled = True
             MakeSaveButtonsAvailable(False)
-            Call changeDevice(GetChannelInfo().IndiceRecordCanaleCorrenteBase0, False)
+            Call GetChannelsControl().VisualizzaCanale(GetChannelsControl().ChannelsNavigator.BindingSource.Position, False)
             StartThread()
         End Sub
 

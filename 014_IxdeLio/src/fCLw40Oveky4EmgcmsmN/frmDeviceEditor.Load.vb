@@ -245,5 +245,132 @@ Partial Friend Class frmDeviceEditor
     Private Sub ApplyExpertModeToTables()
     End Sub
 
+    ' ---- the general page's helpers ----
+
+    ''' <summary>The ASAP2 export is offered (ELF-oriented devices show its button).</summary>
+    Private EnableAsap2 As Boolean = True
+
+    ''' <summary>The notes of the device: the window holds no notes database to connect.</summary>
+    Private Sub ConnettiDBAnnotazioni()
+    End Sub
+
+    ''' <summary>The application's CAN id (the device asks on it) in decimal and hexadecimal, e.g. "2016 (0x7E0)".</summary>
+    Private Sub RefreshApplicationIdBox()
+        CanAdrBox.Text = Trim(Str(DeviceSettingsList(DeviceKey).AskBaseCANId_Application_IDEFI)) & " (0x" & Hex(DeviceSettingsList(DeviceKey).AskBaseCANId_Application_IDEFI) & ")"
+    End Sub
+
+    ''' <summary>The window that holds the kernel's boxes.</summary>
+    Private ReadOnly Property MainKernelForm As frmDeviceEditor
+        Get
+            Return Me
+        End Get
+    End Property
+
+    ''' <summary>The general page's boxes enabled again after the kernel header changed, as expert mode allows.</summary>
+    Public Sub EnableAll(ByVal enabled As Boolean)
+        If enabled Then ApplyExpertMode()
+    End Sub
+
+    ''' <summary>The ELF variable that holds the device's ID string, chosen in the list of the loaded ELF's variables (ELFIDString* of ELFData).</summary>
+    Private Sub SelezionaVariabileID(ByVal filter As String, ByVal multiSelect As Boolean)
+        Using lista As New IxdeLio.FrmListaOggettiELF
+            Dim tabella As DataTable = lista.My_Dataset.Tables.Add("Tabella0")
+            For Each colonna As String In {"_isUsed:Boolean", "Index:Int32", "Livello:String", "Static:Boolean", "Module:String", "Function:String", "Name:String", "Address:String", "Size:Int32", "NByteSingleValue:Int32", "ELFVarType:Byte", "First:Boolean", "FullName:String", "StructuredVariables:Boolean"}
+                tabella.Columns.Add(colonna.Split(":"c)(0), Type.GetType("System." & colonna.Split(":"c)(1)))
+            Next
+            lista.My_ColumnNameToSort = "Address"
+            lista.My_Rowfilter = filter
+            lista.My_MultiSelectFlag = multiSelect
+            lista.My_ElfColumnsToShow = New String(,) {{"Name", "Name"}, {"Address", "Address"}, {"Size", "Size"}}
+            lista.CaricaValoriElfici()
+            lista.ShowDialog(Me)
+            If lista.My_Record Is Nothing OrElse lista.My_RecordsCount = 0 Then Exit Sub
+            Dim elfRow As DataRow = DeviceDataSet.Tables("ELFData").Rows(0)
+            elfRow("ELFIDStringName") = lista.My_Record(0)("FullName")
+            elfRow("ELFIDStringAddress") = lista.My_Record(0)("Address")
+            elfRow("ELFIDStringSize") = lista.My_Record(0)("Size")
+            AziendaDeviceModified(True)
+        End Using
+    End Sub
+
+    ''' <summary>The device's tab (TabCan row) whose tables the byte order and kernel id apply to.</summary>
+    Private CurrentSpecificSourceTabCanIndex As Integer = 0
+
+    ''' <summary>After the byte order or the kernel id changed the channels are shown again and the device marked changed.</summary>
+    Private Sub ReOrderTheTables(ByVal tabCanIndex As Integer, ByRef labelsChecked As Boolean)
+        labelsChecked = False
+        AziendaDeviceModified(True)
+        GetChannelsControl().RiempiDataGridCanali()
+        MakeSaveButtonsAvailable(False)
+    End Sub
+
+    ''' <summary>A change of the memory map or of the CAN-id list: the device changed (when modified) and Save offered.</summary>
+    Public Sub VisualizzaMemoryMapByteModificata_pezzo_di_memoria(Optional ByVal modified As Boolean = False)
+        If modified Then AziendaDeviceModified(True)
+        MakeSaveButtonsAvailable(False)
+    End Sub
+
+    ''' <summary>With automatic validation switched on, the device is validated against the ELF at once (same arguments as OpenElf_DialogConfirmation).</summary>
+    Private Sub addAppInFileChangedDictionary(ByVal elfFile As String, ByVal checkSumEnabled As Boolean, ByVal elfEcuComp As Boolean, ByVal selectedEcuComp As String, ByVal selectedInsideFiles As Boolean, ByVal onlyCheckSumMessage As Boolean)
+        OpenElf_DialogConfirmation(elfFile, checkSumEnabled, elfEcuComp, selectedEcuComp, selectedInsideFiles, onlyCheckSumMessage)
+    End Sub
+
+    ' ---- closing: the grids' column layout kept in the editor's settings, the panels released ----
+
+    ''' <summary>The columns of a panel's grid (width, shown, order) kept in the editor's settings under the panel's name.</summary>
+    Private Sub Db_OperDynamicFields(ByVal panel As String, ByVal grid As DataGridView)
+        If grid Is Nothing Then Exit Sub
+        If AppSettings.SettingsData.Tables.Contains(panel) Then AppSettings.SettingsData.Tables.Remove(panel)
+        Dim layout As DataTable = AppSettings.SettingsData.Tables.Add(panel)
+        layout.Columns.Add("Name", GetType(String))
+        layout.Columns.Add("Width", GetType(Integer))
+        layout.Columns.Add("Visible", GetType(Boolean))
+        layout.Columns.Add("DisplayIndex", GetType(Integer))
+        For Each c As DataGridViewColumn In grid.Columns
+            layout.Rows.Add(c.Name, c.Width, c.Visible, c.DisplayIndex)
+        Next
+    End Sub
+
+    Private Sub ResetCurvesData()
+        If GetCalibrationCurvesControl() IsNot Nothing Then GetCalibrationCurvesControl().ARRAY_ALL.DataSource = Nothing
+    End Sub
+
+    Private Sub ResetMapsData()
+        If GetCalibrationMapsControl() IsNot Nothing Then GetCalibrationMapsControl().ARRAY_ALL.DataSource = Nothing
+    End Sub
+
+    Private Sub ResetCuboidsData()
+        If GetCalibrationCuboidsControl() IsNot Nothing Then GetCalibrationCuboidsControl().ARRAY_ALL.DataSource = Nothing
+    End Sub
+
+    Private Sub ResetChannelsData()
+        If GetChannelsControl() IsNot Nothing Then GetChannelsControl().CHANNELS_ALL.DataSource = Nothing
+    End Sub
+
+    Private Sub ResetVirtualChannelsData()
+        If GetVirtualChannelsControl() IsNot Nothing Then GetVirtualChannelsControl().VIRTUALCHANNELS_ALL.DataSource = Nothing
+    End Sub
+
+    Private Sub ResetValuesData()
+        If GetCalibrationValuesControl() IsNot Nothing Then GetCalibrationValuesControl().VALUES_ALL.DataSource = Nothing
+    End Sub
+
+    Private Sub ResetGroupsData()
+        If GetGroupsControl() IsNot Nothing Then GetGroupsControl().GROUP_DATAGRID.DataSource = Nothing
+    End Sub
+
+    ''' <summary>The page's grid drawn again when its page is shown.</summary>
+    Private Sub AggiornaVistaTab(ByVal grid As DataGridView, ByVal owner As Form)
+        grid.Refresh()
+    End Sub
+
+    ' ---- the ELF-oriented switch ----
+
+    ''' <summary>The ELF's fields of the general page shown again once ELFData was cleared.</summary>
+    Private Sub ResetElfData(ByVal clear As Boolean)
+        If clear AndAlso ElfClassObject IsNot Nothing Then ElfClassObject.MyElfoLetto = False
+        ValorizzaDatiELF()
+    End Sub
+
 End Class
 End Namespace
