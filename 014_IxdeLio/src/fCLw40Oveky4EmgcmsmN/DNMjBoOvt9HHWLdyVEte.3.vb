@@ -160,7 +160,7 @@ Partial Friend Class frmDeviceEditor
                     SharedVars.ECTDevicesXMLClassObj.MyWriteXML_device_DeviceFileName(Me, SharedVars.MyRemotableDatabaseManagementInterfaceObj, DeviceDataSet, SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice), SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseNameFromDeviceDatabaseIndex(extern_shared_IndiceDevice), DeviceIsEncrypted, False, False, "", False, False)
 
                     '6) SQL solo x Descrizione; riassegnare SOLO x solo x Descrizione 
-                    SharedVars.ECTDevicesXMLClassObj.LoadDeviceList(Me, SharedVars.MyRemotableDatabaseManagementInterfaceObj, ConnectionString, IxdeLio.EditorElaborazioneTabCanModule.GetELFCodesAndPaths(), False, False, DbAbsName)
+                    SharedVars.ECTDevicesXMLClassObj.LoadDeviceList(Me, SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, "IxdeLio2", False, False, False)
                     'ripristino extern_shared_IndiceDevice(geloso!!!)
                     For k As Integer = 0 To SharedVars.ECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows.Count - 1
                         If UCase(CStr(SharedVars.ECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows(k)("DeviceName"))) = UCase(DeviceDataSet.DataSetName) Then

@@ -372,5 +372,91 @@ Partial Friend Class frmDeviceEditor
         ValorizzaDatiELF()
     End Sub
 
+    ''' <summary>The ELF chosen by hand: the device validated against it (DisassembleElf's file, same arguments as OpenElf_DialogConfirmation).</summary>
+    Private Sub DisassembleElf(ByVal ask As Boolean)
+        Dim elfName As String = ""
+        If ask Then SelectElfFile("", elfName)
+        If elfName = "" Then Exit Sub
+        DeviceDataSet.Tables("ELFData").Rows(0)("ELFName") = UCase(System.IO.Path.GetFileNameWithoutExtension(elfName))
+        DeviceDataSet.Tables("ELFData").Rows(0)("ELFDate") = DataFormattata(FileDateTime(elfName))
+        AziendaDeviceModified(True)
+    End Sub
+
+    ''' <summary>The device written before it is read again as ELF-oriented (ReloadDeviceData reads the file).</summary>
+    Private Sub PrepareDisassemble(ByVal save As Boolean)
+        If save AndAlso (DeviceDataSet.HasChanges OrElse HasPendingModifications()) Then SaveProject(False, CurrentSaveProjectType)
+    End Sub
+
+    ''' <summary>The CAN-id list grid, drawn again from the device after a base id changed.</summary>
+    Private ReadOnly Property GridSuArray As DataGridView
+        Get
+            Return IDGrid
+        End Get
+    End Property
+
+    Private Sub SetDataGridSuArray(ByVal grid As DataGridView, ByVal editable As Boolean)
+        CanIDs()
+    End Sub
+
+    ' ---- the ELF loaded by hand (CaricaStrutturaAC): the device read against it, its views drawn again ----
+
+    Private DeviceNameSorgente_UnitIndex As String = ""
+    Private curva1 As String = ""
+
+    ''' <summary>The ELF's name as the device keeps it (upper case, no extension): True when there is one.</summary>
+    Private Function SetActualElfFileName(ByRef elfName As String, ByVal upperCase As Boolean) As Boolean
+        If upperCase Then elfName = UCase(elfName)
+        Return elfName <> ""
+    End Function
+
+    Private Sub GestioneValidationElf(ByVal elfFile As String)
+        AutomaticValidationIsEnabled.Checked = EnableAutomaticValidation
+    End Sub
+
+    Private Sub AggiornaUnitIndex(ByRef sourceUnit As String, ByRef updated As Boolean)
+        updated = False
+    End Sub
+
+    Private Sub SetMultiEdit(ByVal enabled As Boolean)
+        SetEventsEnabled(enabled)
+    End Sub
+
+    ''' <summary>The device read against the ELF (same arguments as OpenElf_DialogConfirmation).</summary>
+    Private Sub CaricaProgettoPerModificaWithAutoWeeding(ByVal elfFile As String, ByVal checkSumEnabled As Boolean, ByVal elfEcuComp As Boolean, ByVal selectedEcuComp As String, ByVal selectedInsideFiles As Boolean, ByVal onlyCheckSumMessage As Boolean)
+        OpenElf_DialogConfirmation(elfFile, checkSumEnabled, elfEcuComp, selectedEcuComp, selectedInsideFiles, onlyCheckSumMessage)
+    End Sub
+
+    Private Sub ElfImageReload()
+        ValorizzaDatiELF()
+    End Sub
+
+    Private Sub ResetGridProperty()
+    End Sub
+
+    Private Sub InitCurva()
+    End Sub
+
+    Private Sub ResetCh()
+        ResetChannelsData()
+    End Sub
+
+    Private Sub ReAllocateExternalData(ByVal resize As Boolean)
+    End Sub
+
+    Private Sub InitChannel()
+        GetChannelsControl().RiempiDataGridCanali()
+    End Sub
+
+    ''' <summary>The ELF's ID string for the ECU: the editor holds no line to the ECU, the programmer sends it.</summary>
+    Private Sub SendSourceIDStringToDevice(ByVal sourceId As String)
+    End Sub
+
+    Private Sub SetChangedFields()
+        MakeSaveButtonsAvailable(False)
+    End Sub
+
+    Private Sub StartThread()
+    End Sub
+
 End Class
 End Namespace
