@@ -458,5 +458,12 @@ Partial Friend Class frmDeviceEditor
     Private Sub StartThread()
     End Sub
 
+    ''' <summary>Virtual channel index (base 0) made current in its grid, which shows it in the panel.</summary>
+    Private Sub ValorizzaControlliVirtuali(ByVal index As Integer, ByVal reload As Boolean)
+        Dim grid As DataGridView = GetVirtualChannelsControl().VIRTUALCHANNELS_ALL
+        If index < 0 OrElse index >= grid.Rows.Count OrElse grid.Columns.Count = 0 Then Exit Sub
+        grid.CurrentCell = grid.Rows(index).Cells(Math.Max(0, grid.FirstDisplayedScrollingColumnIndex))
+    End Sub
+
 End Class
 End Namespace
