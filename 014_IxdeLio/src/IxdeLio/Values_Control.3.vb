@@ -10,8 +10,8 @@ Namespace IxdeLio
 
             Dim IncrizzamentoDiDefault As Boolean
 
-            ' Without a database connection the sidebar is left untouched.
-            If ELF_File_Editor.CON_DB Then
+            ' Without a device loaded the sidebar is left untouched.
+            If DeviceDataSet IsNot Nothing Then
 
                 IncrizzamentoDiDefault = GestioneIncrizzamento(True)
 

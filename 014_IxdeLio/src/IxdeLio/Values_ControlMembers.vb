@@ -53,5 +53,15 @@ Partial Public Class Values_Control
         CambiaRecordSecco()
     End Sub
 
+    ''' <summary>The bar's Signed item (8): the current record's Signed column.</summary>
+    Private Function TipoEncoding() As Boolean
+        Return CBool(CType(Values_Navigator.BindingSource.Current, DataRowView).Row("Signed"))
+    End Function
+
+    ''' <summary>The bar's Float item (9): the current record's Float column.</summary>
+    Private Function TipoVar() As Boolean
+        Return CBool(CType(Values_Navigator.BindingSource.Current, DataRowView).Row("Float"))
+    End Function
+
 End Class
 End Namespace
