@@ -173,7 +173,7 @@ Partial Public Class ChannelsControl
                 If SetModified Then
                     SetChangedflag(True)
                     ProgramProperties.ExtractAndApplyUnitOfMeasureCode()
-                    RiempiControlliCanale()
+                    VisualizzaCanale(IndiceRecordCanaleCorrenteBase0, True)
                     RiempiDefaultCanale()
                 End If
             End If
