@@ -27,6 +27,12 @@ Partial Public Class FormulasControl
 
     Private tabOrderAttivo As Boolean
 
+    ''' <summary>The panel shown on the device's formulas when it loads.</summary>
+    Private Sub FormulasControl_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+        CollegaNavigatore(Formulas_Navigator, "CalibrationFormulas")
+        CaricaPagina(False)
+    End Sub
+
     ''' <summary>The panel's fields, references and buttons shown again from the current formula.</summary>
     Private Sub CaricaPagina(ByVal ricarica As Boolean)
         If ricarica AndAlso Formulas_Navigator.BindingSource IsNot Nothing Then Formulas_Navigator.BindingSource.ResetBindings(False)

@@ -84,6 +84,7 @@ Public Class IncrementsControl
     Private Sub IncrementsControl_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         Me.cerca.ToolTipText = GetLangItem("frmDeviceEditor", "TXT35", Nothing)
         CollegaNavigatore(IncrementsNavigator, "Increments")
+        PermetteModificare = ModificaAbilitata
     End Sub
 
     Private Sub RICERCATO_Increment_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles RICERCATO_Increment.KeyDown

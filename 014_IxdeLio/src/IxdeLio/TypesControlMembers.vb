@@ -3,6 +3,15 @@ Imports CalneZa.StringModule
 Namespace IxdeLio
 Partial Public Class TypesControl
 
+    ''' <summary>The panel shown on the device's descriptors when it loads, its handlers then active.</summary>
+    Private Sub TypesControl_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+        If DeviceDataSet Is Nothing OrElse Not DeviceDataSet.Tables.Contains("CalibrationTypes") Then Exit Sub
+        CollegaNavigatore(TypesNavigator, "CalibrationTypes")
+        UserEnabled = True
+        GestioneEventiAttiva = True
+        AggiornaHeader()
+    End Sub
+
     ''' <summary>
     ''' The descriptor's row shown in the panel: each field TYPE_x takes the row's column x, each selector box the column its
     ''' Tag names; the category's text follows.
