@@ -35,5 +35,40 @@ Partial Module DeviceModule
         finestra.StartPosition = FormStartPosition.CenterParent
     End Sub
 
+    ''' <summary>
+    ''' The menu file's lists (table Lists of IxdeLio.SDBX: ID, Type, a text per language L0, L1 ...), as the panels' type
+    ''' lists read them: the first table of the set. Read once from SharedVars.ApplicationMenu.
+    ''' </summary>
+    Private _listsDataSet As DataSet
+    Public ReadOnly Property ListsDataSet As DataSet
+        Get
+            If _listsDataSet Is Nothing Then
+                _listsDataSet = New DataSet
+                If SharedVars.ApplicationMenu IsNot Nothing AndAlso SharedVars.ApplicationMenu.Tables.Contains("Lists") Then _listsDataSet.Tables.Add(SharedVars.ApplicationMenu.Tables("Lists").Copy)
+            End If
+            Return _listsDataSet
+        End Get
+    End Property
+
+    ''' <summary>A new copy of the lists whose DefaultView shows the rows of the selection (IDs are two-digit text).</summary>
+    Public Sub FilterTable(ByVal strSelection As String, ByRef tDatatable As DataTable)
+        tDatatable = ListsDataSet.Tables(0).Copy
+        tDatatable.DefaultView.RowFilter = strSelection
+    End Sub
+
+    ''' <summary>The types a calibration value takes (the lists' CalibrationObjectType 01, 06, 10 and 50).</summary>
+    Public ReadOnly Property CalibrationIdTable As DataTable
+        Get
+            Dim tabella As DataTable = Nothing
+            FilterTable("(Type='CalibrationObjectType') AND (ID='01' OR ID='06' OR ID='50' OR ID='10')", tabella)
+            Return tabella
+        End Get
+    End Property
+
+    ''' <summary>True commits the device's pending row changes (the panels mark the device changed through SetChangedflag).</summary>
+    Public Sub SalvataggioFlagSoloCommit(ByVal commit As Boolean)
+        If commit AndAlso DeviceDataSet IsNot Nothing Then DeviceDataSet.AcceptChanges()
+    End Sub
+
 End Module
 End Namespace

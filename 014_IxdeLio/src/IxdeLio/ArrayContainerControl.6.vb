@@ -18,9 +18,9 @@ Partial Class ArrayContainerControl
         Visible = False
         ARRAY_ALL.RowTemplate.Height = AltezzaRigaDgv            'Altezza riga
 
-        ' Keys pressed in the search box go to the same handler as the grid.
-        AddHandler RICERCATO_Array.Control.PreviewKeyDown, AddressOf DGV_KeyDown
-        RICERCATO_Array.ToolTipText = frmDeviceEditor_TOOLTIP_GO_SEARCH
+        ' Enter in the search box reaches its KeyDown (the search).
+        AddHandler RICERCATO_Array.Control.PreviewKeyDown, AddressOf SearchText_PreviewKeyDown
+        RICERCATO_Array.ToolTipText = SearchToolTipText
 
         ' The order of Add sets the index: 0 ExclamationMark, 1 Wrong, 2 Good. Reordering changes
         ' which icon an index shows.
@@ -32,7 +32,7 @@ Partial Class ArrayContainerControl
 
         InizializzaDgv(Me)                                            'Inizializza il datagrid delle variabili e imposta i default per le colonne
 
-        Carico_lingua_form(cpL, FILES_LANGUAGE_DEVICE_EDITOR, Me, "frmDeviceEditor", True)
+        Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, "frmDeviceEditor", True)
 
         MainBand.Tooltip = GetLangItem("frmDeviceEditor", "LABEL_CH_PROPERTYMAINBAND", Nothing)
 
@@ -51,21 +51,21 @@ Partial Class ArrayContainerControl
         Dim MainProps As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
         ' These keys are the item ids that come back as itemId in the change handler.
         ' Dictionary.Add throws on a duplicate key, so each id is used once per group.
-        MainProps.Add(0, New ValnoTix.Types.propertyItem("FactoryName", GetLangItem("frmDeviceEditor", "LABEL_CH_FACTORYNAME", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(0, New ValnoTix.Types.propertyItem("FactoryName", GetLangItem("frmDeviceEditor", "LABEL_CH_FACTORYNAME", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not ModalitaAvanzata, True, ArrayBar.EnabledControlForeColor, Nothing))
         MainProps.Add(30, New ValnoTix.Types.propertyItem("Type", GetLangItem("frmDeviceEditor", "LABEL_C_TYPE", Nothing), PROPERTYCONTROL_ITEMTYPE.COMBOBOX, Nothing, Nothing, TypeNameList))
-        MainProps.Add(1, New ValnoTix.Types.propertyItem("Address", GetLangItem("frmDeviceEditor", "LABEL_CH_ADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, False, NOT_USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(1, New ValnoTix.Types.propertyItem("Address", GetLangItem("frmDeviceEditor", "LABEL_CH_ADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, False, ModalitaAvanzata, ArrayBar.EnabledControlForeColor, Nothing))
         Dim MinV As Double
         Dim MaxV As Double
         ' The offset is bounded from 0 to &H7FFFFFFF (2147483647), the largest positive 32-bit
         ' value.
-        MainProps.Add(3, New ValnoTix.Types.propertyItem("OffsetByte", GetLangItem("frmDeviceEditor", "LABEL_C_OFFSETBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing, -1, 0, &H7FFFFFFFL))
+        MainProps.Add(3, New ValnoTix.Types.propertyItem("OffsetByte", GetLangItem("frmDeviceEditor", "LABEL_C_OFFSETBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not ModalitaAvanzata, True, ArrayBar.EnabledControlForeColor, Nothing, -1, 0, &H7FFFFFFFL))
         ' The byte count starts at 1, so a zero-length array falls outside the range.
         MinV = 1
         MaxV = &H7FFFFFFFL
-        MainProps.Add(5, New ValnoTix.Types.propertyItem("NByte", GetLangItem("frmDeviceEditor", "LABEL_C_NBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing, -1, MinV, MaxV))
-        MainProps.Add(7, New ValnoTix.Types.propertyItem("UseMaxSize", GetLangItem("frmDeviceEditor", "LABEL_X_USEMAXSIZE", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, NOT_USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
-        MainProps.Add(8, New ValnoTix.Types.propertyItem("Signed", GetLangItem("frmDeviceEditor", "LABEL_CH_SIGNED", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, Not NOT_USED_IN_ELF, True, ArrayBar.EnabledControlForeColor, Nothing))
-        MainProps.Add(9, New ValnoTix.Types.propertyItem("Float", GetLangItem("frmDeviceEditor", "LABEL_CH_FLOAT", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, NOT_USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(5, New ValnoTix.Types.propertyItem("NByte", GetLangItem("frmDeviceEditor", "LABEL_C_NBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not ModalitaAvanzata, True, ArrayBar.EnabledControlForeColor, Nothing, -1, MinV, MaxV))
+        MainProps.Add(7, New ValnoTix.Types.propertyItem("UseMaxSize", GetLangItem("frmDeviceEditor", "LABEL_X_USEMAXSIZE", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, ModalitaAvanzata, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(8, New ValnoTix.Types.propertyItem("Signed", GetLangItem("frmDeviceEditor", "LABEL_CH_SIGNED", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, Not ModalitaAvanzata, True, ArrayBar.EnabledControlForeColor, Nothing))
+        MainProps.Add(9, New ValnoTix.Types.propertyItem("Float", GetLangItem("frmDeviceEditor", "LABEL_CH_FLOAT", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, ModalitaAvanzata, ArrayBar.EnabledControlForeColor, Nothing))
         MainProps.Add(12, New ValnoTix.Types.propertyItem("NByteSingleValue", GetLangItem("frmDeviceEditor", "LABEL_C_NBYTESINGLEVALUE", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, False, True, ArrayBar.EnabledControlForeColor, Nothing))
         MainProps.Add(10, New ValnoTix.Types.propertyItem("EquiSpaced", GetLangItem("frmDeviceEditor", "LABEL_C_EQUISPACED", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX))
 
@@ -79,20 +79,20 @@ Partial Class ArrayContainerControl
         ' The column name follows the current language number: Str gives a leading space for
         ' non-negative numbers and Trim removes it, so Lingua = 2 reads and writes column
         ' "VarNameL2".
-        NameProps.Add(15, New ValnoTix.Types.propertyItem("VarNameL" & Trim(Str(Lingua)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT))
+        NameProps.Add(15, New ValnoTix.Types.propertyItem("VarNameL" & Trim(Str(SharedVars.extern_Selected_Language)), GetLangItem("frmDeviceEditor", "LABEL_CH_DISPLAYID", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT))
 
-        NameProps.Add(16, New ValnoTix.Types.propertyItem("DescL" & Trim(Str(Lingua)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT))
+        NameProps.Add(16, New ValnoTix.Types.propertyItem("DescL" & Trim(Str(SharedVars.extern_Selected_Language)), GetLangItem("frmDeviceEditor", "LABEL_CH_DESCRIPTION", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT))
 
-        NameProps.Add(17, New ValnoTix.Types.propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, "", Nothing, USED_IN_ELF, USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
+        NameProps.Add(17, New ValnoTix.Types.propertyItem("ASAPName", GetLangItem("frmDeviceEditor", "LABEL_CH_ASAP3", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, "", Nothing, Asap3Abilitato, Asap3Abilitato, ArrayBar.EnabledControlForeColor, Nothing))
 
-        NameProps.Add(18, New ValnoTix.Types.propertyItem("ASAP3UsesELFAddress", GetLangItem("frmDeviceEditor", "LABEL_C_ASAP3USESELFADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, USED_IN_ELF, USED_IN_ELF, ArrayBar.EnabledControlForeColor, Nothing))
+        NameProps.Add(18, New ValnoTix.Types.propertyItem("ASAP3UsesELFAddress", GetLangItem("frmDeviceEditor", "LABEL_C_ASAP3USESELFADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, Asap3Abilitato, Asap3Abilitato, ArrayBar.EnabledControlForeColor, Nothing))
         'Name
         AvailableGroups.Add(1, New ValnoTix.Types.propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NAMESPROPERTYGROUP", Nothing), NameProps, True, True))
 
         '****************EV*********************************
         Dim EVProps As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
-        ' The item is shown only when both NOT_USED_IN_ELF and ASAP2_EXPORT_ENABLED hold.
-        EVProps.Add(60, New ValnoTix.Types.propertyItem("Exportable", GetLangItem("frmDeviceEditor", "LABEL_C_EXPORTTOASAP2", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, True, NOT_USED_IN_ELF And ASAP2_EXPORT_ENABLED))
+        ' The item is shown only when both ModalitaAvanzata and ASAP2_EXPORT_ENABLED hold.
+        EVProps.Add(60, New ValnoTix.Types.propertyItem("Exportable", GetLangItem("frmDeviceEditor", "LABEL_C_EXPORTTOASAP2", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, True, ModalitaAvanzata And ASAP2_EXPORT_ENABLED))
         EVProps.Add(61, New ValnoTix.Types.propertyItem("Open", GetLangItem("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, True, True, Nothing, Nothing, -1, Double.NaN, Double.NaN, GetLangItem("ToolTip", "OPENVARIABLE", Nothing)))
 
         'Name
@@ -152,16 +152,16 @@ Partial Class ArrayContainerControl
                             Select Case item.Name
                                 Case "Notes"
                                     ' Notes is the only long-text item written back.
-                                    ' AggiornaCampoStringa returns True only when the stored text
-                                    ' changed.
-                                    If AggiornaCampoStringa(CType(MyNavigator.BindingSource.Current, DataRowView).Row, item.Name, CStr(ValueToSend), True, BarColor, ResetColor, False, False) Then
+                                    ' InserisciValoreNelRecord returns True when the text is
+                                    ' taken (written when it differs).
+                                    If InserisciValoreNelRecord(CType(MyNavigator.BindingSource.Current, DataRowView).Row, item.Name, CStr(ValueToSend), True, BarColor, ResetColor, False, False) Then
                                         ProjectChange = True
                                     End If
                             End Select
                         Case PROPERTYCONTROL_ITEMTYPE.COMBOBOX
                             Select Case item.Name
                                 Case "Type"
-                                    Dim newID As Integer = TypeListbox_TO_ID(CStr(ValueToSend))
+                                    Dim newID As Integer = get_ID_type(CStr(ValueToSend))
                                     Dim OldID As Integer = GetIDType_DataRow(CType(MyNavigator.BindingSource.Current, DataRowView).Row)
                                     ' Picking the type already stored does nothing and does not
                                     ' mark the project changed.
@@ -183,7 +183,7 @@ Partial Class ArrayContainerControl
 
                             Dim NewString As String = CStr(ValueToSend)
                             ' The bar shows the new string only when the record accepted a change.
-                            If AggiornaCampoStringa(CType(MyNavigator.BindingSource.Current, DataRowView).Row, item.Name, NewString, True, BarColor, ResetColor, False, False) Then
+                            If InserisciValoreNelRecord(CType(MyNavigator.BindingSource.Current, DataRowView).Row, item.Name, NewString, True, BarColor, ResetColor, False, False) Then
                                 'stringa cambiata
                                 ArrayBar.ChangeItem(itemId, Nothing, NewString, Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
                                 ProjectChange = True

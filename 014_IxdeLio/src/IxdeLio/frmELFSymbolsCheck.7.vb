@@ -139,9 +139,8 @@ Partial Public Class FrmELFSymbolsCheck
             ColPosition = ColPosition + 1
         End If
 
-        ' The upper bound is inclusive, so language indexes from 0 to maxDBTableVariableCount are
-        ' checked.
-        For ii As Integer = 0 To ModuleVariables.Configuration.maxDBTableVariableCount
+        ' The upper bound is inclusive, so every language index of the editor is checked.
+        For ii As Integer = 0 To UBound(SharedVars.LanguageNames)
             Dim nomecol As String = "VarNameL" + Trim(Str(ii))
             If CurrentTable.Columns.Contains(nomecol) Then
                 elfcheckgrid.Columns.Add(nomecol, nomecol)
@@ -157,8 +156,8 @@ Partial Public Class FrmELFSymbolsCheck
                 elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).HeaderText = GetLangItem("frmELFSymbolsCheck", "CO_DESCRIPTION", Nothing)
                 ' Of the description columns, only the one for the selected language is shown and
                 ' given a display position.
-                elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).Visible = ii = LanguageSelected
-                If ii = LanguageSelected Then
+                elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).Visible = ii = SharedVars.extern_Selected_Language
+                If ii = SharedVars.extern_Selected_Language Then
                     elfcheckgrid.Columns(elfcheckgrid.Columns.Count - 1).DisplayIndex = ColPosition
                     ColPosition = ColPosition + 1
                 End If
@@ -283,7 +282,7 @@ Partial Public Class FrmELFSymbolsCheck
                     ' the end of the wrap.
                     OldRowIndex = 0
                 End If
-                SearchedFactoryName = Al3Tasti(UCase(Trim(RICERCATO.Text)))
+                SearchedFactoryName = LikeStringWildcardsPlain(UCase(Trim(RICERCATO.Text)))
 
                 ' The search wraps around: it runs from the row after the current one to the end,
                 ' then from 0 up to the current row, so the current row is tested last. Both sides
