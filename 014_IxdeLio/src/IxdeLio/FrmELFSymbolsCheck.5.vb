@@ -133,7 +133,7 @@ Partial Public Class FrmELFSymbolsCheck
 
         Select Case CurrentTable.TableName
             Case "Channels"
-                Dim KnownVar As Boolean = VariabileConosciuta(CStr(row("FactoryName")))
+                Dim KnownVar As Boolean = IsFactoryNameInElfFile(CStr(row("FactoryName")))
                 Dim OldType As Integer = CInt(row("Type"))
                 Dim UpdatedTypeDependingOnSize As Integer
                 ' Both NByte and NByteSingleValue must exist for Channels, because And evaluates

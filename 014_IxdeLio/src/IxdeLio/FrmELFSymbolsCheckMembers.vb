@@ -33,5 +33,140 @@ Partial Public Class FrmELFSymbolsCheck
     ''' <summary>The Type the form gives a cuboid or another table's variable (nothing sets another).</summary>
     Private myObjectType As Integer
 
+    ''' <summary>The grid's column widths and order kept in the settings under the list's name (section ELFObjectList).</summary>
+    Private Sub ValidationList(ByVal nome As String, ByVal griglia As DataGridView)
+        Dim stato As New System.Text.StringBuilder
+        For Each colonna As DataGridViewColumn In griglia.Columns
+            stato.Append(colonna.Name).Append("=").Append(colonna.DisplayIndex).Append(",").Append(colonna.Width).Append(";")
+        Next
+        SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "ELFObjectList", nome, stato.ToString)
+    End Sub
+
+    ''' <summary>The breakpoint counts' added values follow the counts where they are not fixed at 0 (see DisplayDimensions).</summary>
+    Private Sub CalcResultCount()
+        If BreakPoint1_CountPlusValue.Text <> "0" Then BreakPoint1_CountPlusValue.Text = BreakPoint1_Count.Value.ToString
+        If BreakPoint2_CountPlusValue.Text <> "0" Then BreakPoint2_CountPlusValue.Text = BreakPoint2_Count.Value.ToString
+    End Sub
+
+    ''' <summary>The navigator on the grid's current row.</summary>
+    Private Sub AggiornaIndicatori()
+        If MyObjectsNavigator.BindingSource IsNot Nothing AndAlso YpB017VBQ2s < MyObjectsNavigator.BindingSource.Count Then MyObjectsNavigator.BindingSource.Position = YpB017VBQ2s
+    End Sub
+
+    ''' <summary>The type chosen in the list written into the current element.</summary>
+    Private Sub AggiornaElementoConTipo()
+        If MyObjectsNavigator.BindingSource.Current Is Nothing OrElse TYPES_LIST.SelectedValue Is Nothing Then Exit Sub
+        Dim riga As DataRow = CType(MyObjectsNavigator.BindingSource.Current, DataRowView).Row
+        If CInt(riga("Type")) <> CInt(TYPES_LIST.SelectedValue) Then riga("Type") = CInt(TYPES_LIST.SelectedValue)
+    End Sub
+
+    ''' <summary>The current element's counts and size shown again after its type or size changed.</summary>
+    Private Sub AggiornaLFW()
+        If MyObjectsNavigator.BindingSource.Current Is Nothing Then Exit Sub
+        DisplayDimensions()
+        DimensionsValueChanged()
+    End Sub
+
+    ''' <summary>The grid shown on the table again after rows were added (True: on the last one).</summary>
+    Private Sub Leggo_Dati_DaTabella(ByVal ultima As Boolean)
+        MyObjectsNavigator.BindingSource.ResetBindings(False)
+        If ultima AndAlso MyObjectsNavigator.BindingSource.Count > 0 Then MyObjectsNavigator.BindingSource.Position = MyObjectsNavigator.BindingSource.Count - 1
+    End Sub
+
+    ''' <summary>The rows' change marks (up/down images, one a row) made again for the table's rows.</summary>
+    Private Sub aggiornaTassoVariazione(ByVal azzera As Boolean)
+        If azzera OrElse WaveTableUpImage Is Nothing Then
+            ReDim WaveTableUpImage(CurrentTable.Rows.Count - 1)
+            ReDim WaveTableDownImage(CurrentTable.Rows.Count - 1)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' An ELF variable added to the table as a row: its name (factory and ASAP names), address, element size,
+    ''' size, type and ELF sign; the other fields take their defaults. Returns the new row's index.
+    ''' </summary>
+    Private Function CaricaRecord(ByVal tabella As DataTable, ByVal nome As String, ByVal indirizzo As String, ByVal nomeAsap As String, ByVal descrizione As String, ByVal unita As String,
+                                  ByVal nByteSingleValue As Integer, ByVal nByte As Integer, ByVal formato As String, ByVal scalatura As String, ByVal tipo As Integer,
+                                  ByVal minimo As Double, ByVal nomeElf As String, ByVal offset As Integer, ByVal conteggio As Integer, ByVal segno As Boolean, ByVal elfVarType As Byte,
+                                  ByVal elf As Boolean, ByVal gruppo As String, ByVal strutturata As Object, ByVal struttura As Boolean, ByVal bloccata As Boolean, ByVal nascosta As Boolean) As Integer
+        Dim riga As DataRow = tabella.NewRow
+        Dim campi As New Dictionary(Of String, Object) From {{"FactoryName", nome}, {"Address", indirizzo}, {"ASAPName", nomeAsap}, {"NByteSingleValue", nByteSingleValue}, {"NByte", nByte}, {"Type", tipo}, {"ELFVarType", elfVarType}}
+        For Each campo As KeyValuePair(Of String, Object) In campi
+            If tabella.Columns.Contains(campo.Key) Then riga(campo.Key) = campo.Value
+        Next
+        RiempiCampiVuoti(riga)
+        tabella.Rows.Add(riga)
+        Return tabella.Rows.Count - 1
+    End Function
+
+    ''' <summary>The section the ELF symbols belong to (the editor has one).</summary>
+    Private NotInheritable Class DataModule
+        Public Shared CurrentSectionIndex As Integer
+    End Class
+
+    ''' <summary>The symbol row adder: a row added as the ELF list adds its variables (the open form's CaricaRecord).</summary>
+    Private NotInheritable Class TableModule
+        Public Shared Function AddSymbolRow(ByVal tabella As DataTable, ByVal nome As String, ByVal indirizzo As String, ByVal nomeAsap As String, ByVal descrizione As String, ByVal unita As String,
+                                  ByVal nByteSingleValue As Integer, ByVal nByte As Integer, ByVal formato As String, ByVal scalatura As String, ByVal tipo As Integer,
+                                  ByVal minimo As Double, ByVal nomeElf As String, ByVal offset As Integer, ByVal conteggio As Integer, ByVal segno As Boolean, ByVal elfVarType As Byte,
+                                  ByVal elf As Boolean, ByVal gruppo As String, ByVal strutturata As Object, ByVal struttura As Boolean, ByVal bloccata As Boolean, ByVal nascosta As Boolean) As Integer
+            Dim modulo As FrmELFSymbolsCheck = Application.OpenForms.OfType(Of FrmELFSymbolsCheck)().First()
+            Return modulo.CaricaRecord(tabella, nome, indirizzo, nomeAsap, descrizione, unita, nByteSingleValue, nByte, formato, scalatura, tipo, minimo, nomeElf, offset, conteggio, segno, elfVarType, elf, gruppo, strutturata, struttura, bloccata, nascosta)
+        End Function
+    End Class
+
+    ''' <summary>Names that may not be deleted from the list: the reference channels of the device's calibrations.</summary>
+    Private NotInheritable Class GlobalModule
+        Public Shared Function IsProtectedName(ByVal nome As String) As Boolean
+            For Each tabella As DataTable In DeviceDataSet.Tables
+                For Each colonna As DataColumn In tabella.Columns
+                    If Not colonna.ColumnName.EndsWith("ReferenceChannel") Then Continue For
+                    For Each riga As DataRow In tabella.Rows
+                        If riga.RowState <> DataRowState.Deleted AndAlso CStr(If(IsDBNull(riga(colonna)), "", riga(colonna))) = nome Then Return True
+                    Next
+                Next
+            Next
+            Return False
+        End Function
+    End Class
+
+    ''' <summary>How a row is checked: only checked, nothing rewritten.</summary>
+    Private Enum Impostazioni
+        SoloControllo
+    End Enum
+
+    ''' <summary>The table shown (the form's own), whose default storage type is the first of its type list.</summary>
+    Private ReadOnly Property TabCorrente As FrmELFSymbolsCheck
+        Get
+            Return Me
+        End Get
+    End Property
+
+    Private ReadOnly Property TipoSalvataggioPredefinito As Integer
+        Get
+            Dim vista As DataView = TryCast(TYPES_LIST.DataSource, DataView)
+            If vista Is Nothing OrElse vista.Count = 0 Then Return 1
+            Return CInt(vista(0)(TYPES_LIST.ValueMember))
+        End Get
+    End Property
+
+    ''' <summary>A row's checks against the loaded ELF: a name the ELF does not hold is marked on the row; a row saved marks the device changed.</summary>
+    Private NotInheritable Class GestoreDb
+        Public Shared Sub VerificaCanale(ByVal modo As Impostazioni, ByVal riga As DataRow, ByVal riscrivi As Boolean, ByVal conosciuta As Boolean)
+            riga.ClearErrors()
+            If Not conosciuta Then riga.SetColumnError("FactoryName", "ELF")
+        End Sub
+
+        Public Shared Sub VerificaCalibrazione(ByVal riga As DataRow, ByVal riscrivi As Boolean, ByVal silenzioso As Boolean)
+            riga.ClearErrors()
+            If ElfClassObject Is Nothing OrElse Not ElfClassObject.VariableMap.ContainsKey(CStr(riga("FactoryName"))) Then riga.SetColumnError("FactoryName", "ELF")
+        End Sub
+
+        Public Shared Sub SalvaRiga(ByVal modificata As Boolean, ByVal riga As DataRow, ByVal dati As DataSet, ByVal silenzioso As Boolean)
+            riga.EndEdit()
+            If modificata Then SetChangedflag(True)
+        End Sub
+    End Class
+
 End Class
 End Namespace

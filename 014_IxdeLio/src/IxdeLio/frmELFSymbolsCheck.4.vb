@@ -53,7 +53,7 @@ Partial Public Class FrmELFSymbolsCheck
     End Sub
     Private Sub frmELFSymbolsCheck_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' 20080724
-        CommonForms.u7m9xa00ThIPqItsxYvl.eVf06I3vy53("ValidationList", CurrentTableGrid)
+        ValidationList("ValidationList", CurrentTableGrid)
     End Sub
 
     ' Parte eseguito alla pressione di un tasto
