@@ -118,15 +118,7 @@ Partial Public Class FrmELFSymbolsCheck
     ''' <summary>Names that may not be deleted from the list: the reference channels of the device's calibrations.</summary>
     Private NotInheritable Class GlobalModule
         Public Shared Function IsProtectedName(ByVal nome As String) As Boolean
-            For Each tabella As DataTable In DeviceDataSet.Tables
-                For Each colonna As DataColumn In tabella.Columns
-                    If Not colonna.ColumnName.EndsWith("ReferenceChannel") Then Continue For
-                    For Each riga As DataRow In tabella.Rows
-                        If riga.RowState <> DataRowState.Deleted AndAlso CStr(If(IsDBNull(riga(colonna)), "", riga(colonna))) = nome Then Return True
-                    Next
-                Next
-            Next
-            Return False
+            Return CalibrationValueProxy.VerificaSeRecordEModificabile(nome)
         End Function
     End Class
 

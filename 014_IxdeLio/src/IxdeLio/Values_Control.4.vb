@@ -164,7 +164,7 @@ Partial Public Class Values_Control
                                                     CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("NByte") = 0
                                                     CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("NByteSingleValue") = 0
                                                     SetChangedflag(True)
-                                                    frmDeviceEditor.CambiaNbyteDaEditoreEsterno()
+                                                    CambiaNbyteDaEditoreEsterno()
                                                 End If
 
                                                 ValuesBar.ChangeItem(6, , , , , True)
