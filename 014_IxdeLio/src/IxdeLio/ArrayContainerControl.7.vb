@@ -450,7 +450,7 @@ Partial Public Class ArrayContainerControl
         ' This check runs only for databases without RemoteUE file version support.
         If Variabili_globali.RemoteUEFileVersionSupported Then Exit Sub
 
-        Call VerificaIndirizzoESizePerDatabaseNonELFInstruction(riga, _
+        Call FormatoAddressESizePerDatabaseNonELF(riga, _
                                                                 BooleanoAddressCorretto, _
                                                                 BooleanoSizeCorretta)
 
@@ -480,7 +480,7 @@ Partial Public Class ArrayContainerControl
 
 
     Private Sub Array_pulsante_Esporta_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Array_pulsante_Esporta.Click
-        EsportaArray(NomeTabella, ARRAY_ALL, MyNavigator)
+        ExportFormDataGridView(NomeTabella, ARRAY_ALL, MyNavigator)
     End Sub
 
 

@@ -92,5 +92,38 @@ Partial Module ArrayGlobals
         End Get
     End Property
 
+    ''' <summary>The array panels whose type box follows their record (ComboTypeChangedField).</summary>
+    Public ReadOnly Property LoadingSharedAxesRecordset As ArrayContainerControl
+        Get
+            Return GetCalibrationSharedAxesControl()
+        End Get
+    End Property
+
+    Public ReadOnly Property LoadingCurvesRecordset As ArrayContainerControl
+        Get
+            Return GetCalibrationCurvesControl()
+        End Get
+    End Property
+
+    Public ReadOnly Property LoadingMapsRecordset As ArrayContainerControl
+        Get
+            Return GetCalibrationMapsControl()
+        End Get
+    End Property
+
+    Public ReadOnly Property LoadingCuboidsRecordset As ArrayContainerControl
+        Get
+            Return GetCalibrationCuboidsControl()
+        End Get
+    End Property
+
+    ''' <summary>The memory area that holds the calibrations (the memory map's first area of calibration type 1), which an array's address must fall in.</summary>
+    Public ReadOnly Property NameELF_KF As String
+        Get
+            Dim aree As DataRow() = DeviceDataSet.Tables("MemoryMap").Select("CalibrationType = 1")
+            Return If(aree.Length = 0, "", CStr(aree(0)("ID")))
+        End Get
+    End Property
+
 End Module
 End Namespace

@@ -118,5 +118,26 @@ Partial Module CommonModule1
         Next
     End Sub
 
+
+    ''' <summary>The grid's shown columns and rows written to a text file (tab-separated) the user chooses.</summary>
+    Public Sub ExportFormDataGridView(ByVal nomeTabella As String, ByVal griglia As DataGridView, ByVal navigatore As BindingNavigator)
+        Using dialogo As New SaveFileDialog With {.FileName = nomeTabella & ".txt", .Filter = "Text (*.txt)|*.txt|All (*.*)|*.*"}
+            If dialogo.ShowDialog(griglia.FindForm()) <> DialogResult.OK Then Exit Sub
+            Dim colonne As List(Of DataGridViewColumn) = griglia.Columns.Cast(Of DataGridViewColumn)().Where(Function(c) c.Visible).OrderBy(Function(c) c.DisplayIndex).ToList()
+            Dim testo As New System.Text.StringBuilder
+            testo.AppendLine(String.Join(vbTab, colonne.Select(Function(c) c.HeaderText)))
+            For Each riga As DataGridViewRow In griglia.Rows
+                testo.AppendLine(String.Join(vbTab, colonne.Select(Function(c) CStr(If(riga.Cells(c.Index).FormattedValue, "")))))
+            Next
+            IO.File.WriteAllText(dialogo.FileName, testo.ToString)
+        End Using
+    End Sub
+
+    ''' <summary>The address (hexadecimal) and size (a whole number above 0) of a record of a device without ELF checked.</summary>
+    Public Sub FormatoAddressESizePerDatabaseNonELF(ByVal riga As DataRow, ByRef indirizzoOk As Boolean, ByRef dimensioneOk As Boolean)
+        indirizzoOk = ValidEsa3OD(StringaNonNull(riga, "Address"))
+        dimensioneOk = CInt(Val(StringaNonNull(riga, "NByte"))) > 0 OrElse CInt(riga("Type")) = 9
+    End Sub
+
 End Module
 End Namespace

@@ -106,19 +106,6 @@ Partial Public Class Values_Control
         VALUES_ALL.Invalidate()
     End Sub
 
-    ''' <summary>The grid's shown columns and rows written to a text file (tab-separated) the user chooses.</summary>
-    Private Sub ExportFormDataGridView(ByVal nomeTabella As String, ByVal griglia As DataGridView, ByVal navigatore As BindingNavigator)
-        Using dialogo As New SaveFileDialog With {.FileName = nomeTabella & ".txt", .Filter = "Text (*.txt)|*.txt|All (*.*)|*.*"}
-            If dialogo.ShowDialog(FindForm()) <> DialogResult.OK Then Exit Sub
-            Dim colonne As List(Of DataGridViewColumn) = griglia.Columns.Cast(Of DataGridViewColumn)().Where(Function(c) c.Visible).OrderBy(Function(c) c.DisplayIndex).ToList()
-            Dim testo As New System.Text.StringBuilder
-            testo.AppendLine(String.Join(vbTab, colonne.Select(Function(c) c.HeaderText)))
-            For Each riga As DataGridViewRow In griglia.Rows
-                testo.AppendLine(String.Join(vbTab, colonne.Select(Function(c) CStr(If(riga.Cells(c.Index).FormattedValue, "")))))
-            Next
-            IO.File.WriteAllText(dialogo.FileName, testo.ToString)
-        End Using
-    End Sub
 
     ''' <summary>The panel made read-only (or editable again); gives back whether it was read-only.</summary>
     Private Function SetAllFormsUserControlsReadOnly(ByVal solaLettura As Boolean) As Boolean
@@ -423,11 +410,6 @@ Partial Public Class Values_Control
         If e.Button = MouseButtons.Right AndAlso e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then VALUES_ALL.CurrentCell = VALUES_ALL.Rows(e.RowIndex).Cells(e.ColumnIndex)
     End Sub
 
-    ''' <summary>The address (hexadecimal) and size (a whole number above 0) of a record of a device without ELF checked.</summary>
-    Private Sub FormatoAddressESizePerDatabaseNonELF(ByVal riga As DataRow, ByRef indirizzoOk As Boolean, ByRef dimensioneOk As Boolean)
-        indirizzoOk = ValidEsa3OD(StringaNonNull(riga, "Address"))
-        dimensioneOk = CInt(Val(StringaNonNull(riga, "NByte"))) > 0 OrElse CInt(riga("Type")) = 9
-    End Sub
 
     ''' <summary>The grid in the table's order (rows by parameter number), its sort dropped.</summary>
     Private Sub GrigliaOrdinataPerNumeroParametro(ByVal griglia As DataGridView)
