@@ -376,7 +376,7 @@ Partial Public Class ChannelsControl
 
     Private Sub ChannelsNavigator_Inherits_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ChannelsNavigator_Inherits.Click
 
-        GetEreditaCanaliCode()
+        ApriEreditarietaCanaliSelezionati()
 
     End Sub
 

@@ -82,7 +82,7 @@ Partial Public Class ChannelsControl
             Dim elfErrorText As String = ""
             Dim elfErrorCode As Long = 0
 
-            If CalneZa.BriraLix.ELFExists(ELFHrex, elfDate, elfFound, UserSettings.ElfExistsOption) Then
+            If CalneZa.BriraLix.ELFExists(ELFHrex, elfDate, elfFound, SharedVars.extern_CheckELFDateEnable) Then
                 'chiedo all'utente se vuole validare anche le variabili dell'altro device
                 Dim strArray2(0) As String
                 strArray2(0) = ""

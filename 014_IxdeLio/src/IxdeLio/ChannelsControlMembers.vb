@@ -59,6 +59,29 @@ Module ChannelsFunctions
 
 End Module
 
+''' <summary>The views that show channels, brought up to date after the channels changed.</summary>
+Module ChannelsSync
+
+    ''' <summary>The virtual channels panel, which reads the channels, shown again.</summary>
+    Public Sub AggiornaCanaliEsterni()
+        If GetVirtualChannelsControl() IsNot Nothing Then GetVirtualChannelsControl().Refresh()
+    End Sub
+
+    ''' <summary>The channels grid drawn again.</summary>
+    Public Sub AggiornaVisualizzazione()
+        GetChannelsControl().CHANNELS_ALL.Refresh()
+    End Sub
+
+End Module
+
+''' <summary>The panels' search boxes; each panel's own handlers search as the user types.</summary>
+Module RicercatoEvents
+
+    Public Sub Set_Tool_On_RICERCATO(ByVal pannello As Control)
+    End Sub
+
+End Module
+
 Partial Public Class ChannelsControl
 
     ''' <summary>The property bar's drop-down lists (data types, conversions, corrections, logger sizes), filled from the menu texts.</summary>
@@ -202,6 +225,170 @@ Partial Public Class ChannelsControl
         For Each colonna As DataGridViewColumn In CHANNELS_ALL.Columns
             colonna.HeaderText = NomeCampoTradotto("Channels", colonna.DataPropertyName)
         Next
+    End Sub
+
+    ''' <summary>The current channel's fields taken again from its ELF variable (the bar's command).</summary>
+    Private Sub UpdateProprietàLocali()
+        If IndiceRecordCanaleCorrenteBase0 < 0 Then Exit Sub
+        Dim aggiornati As Boolean
+        AllineaCampiELF(Using_ELF_For_Validation, DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0), aggiornati)
+        If aggiornati Then SetChangedflag(True) : VisualizzaCanale(IndiceRecordCanaleCorrenteBase0, True)
+    End Sub
+
+    ''' <summary>The grid's pending edit ended before a channel's value is written from the bar.</summary>
+    Private Sub ClearNeedListChild(ByVal griglia As DataGridView)
+        griglia.EndEdit()
+    End Sub
+
+    ''' <summary>The current channel shown again from its row.</summary>
+    Private Sub SD10s_CHANNELS_UPDATENEEDLIST(ByVal ricarica As Boolean)
+        VisualizzaCanale(IndiceRecordCanaleCorrenteBase0, ricarica)
+    End Sub
+
+    ''' <summary>The channels grid drawn again.</summary>
+    Private Sub SD10s_CHANNELS_UPDATENEEDLIST_ALL(ByVal griglia As DataGridView)
+        griglia.Refresh()
+    End Sub
+
+    ''' <summary>The device marked changed when its channels changed.</summary>
+    Private Sub UpdateDB()
+        ImpostaModificheCanali(VerificaModificheCanali())
+    End Sub
+
+    ''' <summary>The channel's text boxes shown again from its row.</summary>
+    Private Sub RiempiCaselleTestoNonNumericheOCancellaENormalizzaCaselleTestoNumeriche()
+        If ChannelsNavigator.BindingSource IsNot Nothing Then ChannelsNavigator.BindingSource.ResetCurrentItem()
+    End Sub
+
+    ''' <summary>The groups the channel names added to the device's groups where it lacks them; cambiato tells whether that changed it.</summary>
+    Private Sub GestisciItemGruppiParent_Code(ByVal abilitati As Boolean, ByVal riga As DataRow, ByRef cambiato As Boolean)
+        If Not abilitati OrElse Not riga.Table.Columns.Contains("GroupID") Then Exit Sub
+        Dim gruppi As DataTable = DeviceDataSet.Tables("Groups")
+        For Each id As String In StringaNonNull(riga, "GroupID").Split({";"c}, StringSplitOptions.RemoveEmptyEntries)
+            If gruppi.Select("ID='" & id.Replace("'", "''") & "'").Length = 0 Then
+                Dim nuovo As DataRow = gruppi.NewRow
+                nuovo("ID") = id
+                gruppi.Rows.Add(nuovo)
+                cambiato = True
+            End If
+        Next
+    End Sub
+
+    ''' <summary>The channel's group list without repeats; cambiato tells whether that changed it.</summary>
+    Private Sub GestisciItemGruppiChild_Code(ByVal abilitati As Boolean, ByVal riga As DataRow, ByVal dati As DataSet, ByRef cambiato As Boolean)
+        If Not abilitati OrElse Not riga.Table.Columns.Contains("GroupID") Then Exit Sub
+        Dim tenuti As String = String.Join(";", StringaNonNull(riga, "GroupID").Split({";"c}, StringSplitOptions.RemoveEmptyEntries).Distinct())
+        If tenuti <> StringaNonNull(riga, "GroupID") Then riga("GroupID") = tenuti : cambiato = True
+    End Sub
+
+    ''' <summary>The channels grid drawn again.</summary>
+    Private Sub AggiornaGraficoCanali()
+        CHANNELS_ALL.Refresh()
+    End Sub
+
+    ''' <summary>The grid's check-box and combo edits written into the row at once; the device then marked changed.</summary>
+    Private Sub CheckAllPropertiesModify(ByVal griglia As DataGridView)
+        If griglia.IsCurrentCellDirty Then griglia.CommitEdit(DataGridViewDataErrorContexts.Commit)
+        ImpostaModificheCanali(VerificaModificheCanali())
+    End Sub
+
+    Private Sub GridSaveLastCellCheckCheckBoxAndComboBox(ByVal griglia As DataGridView, ByVal e As DataGridViewCellMouseEventArgs)
+        CheckAllPropertiesModify(griglia)
+    End Sub
+
+    ''' <summary>A cell's edit allowed as the device list allows the device's.</summary>
+    Private Sub PreparaModificaCella(ByRef griglia As DataGridView)
+        griglia.ReadOnly = Not ModificaAbilitata
+    End Sub
+
+    ''' <summary>Delete removes the current channel, as the navigator's delete does.</summary>
+    Private Sub GridKeyDown(ByVal griglia As DataGridView, ByVal e As KeyEventArgs)
+        If e.KeyCode = Keys.Delete AndAlso Not griglia.IsCurrentCellInEditMode AndAlso ChannelsNavigator_DeleteItem.Enabled Then DeleteRowFromChannels() : e.Handled = True
+    End Sub
+
+    ''' <summary>A cell drawn as the grid draws it.</summary>
+    Private Sub GridPaint(ByVal sender As Object, ByVal e As DataGridViewCellPaintingEventArgs)
+        e.Paint(e.ClipBounds, DataGridViewPaintParts.All)
+        e.Handled = True
+    End Sub
+
+    ''' <summary>The default value converted in the scale's floating-point form (a floating-point channel) rather than as an integer of the channel's size.</summary>
+    Private Function GetAllow100Per100() As Boolean
+        Return TipoDatoInVirgolaMobile()
+    End Function
+
+    ''' <summary>The current channel is signed.</summary>
+    Private Function SignedCheck100Per100() As Boolean
+        Return StringaNonNull(DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0), "Signed") = "True"
+    End Function
+
+    ''' <summary>The dialogs the window opened closed before the current channel is rebuilt.</summary>
+    Private Sub CloseAllToolWindows()
+        For Each finestra As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Owner IsNot Nothing AndAlso f.Owner Is FindForm()).ToList()
+            finestra.Close()
+        Next
+    End Sub
+
+    ''' <summary>The grid's column headers shown or hidden, each click the other way.</summary>
+    Private Function LeggiModalitaVisualizzazione() As Boolean
+        Return Not CHANNELS_ALL.ColumnHeadersVisible
+    End Function
+
+    Private Sub ImpostaModalitaVisualizzazione(ByVal intestazioni As Boolean)
+        CHANNELS_ALL.ColumnHeadersVisible = intestazioni
+    End Sub
+
+    ''' <summary>The default value's items are shown in the advanced mode.</summary>
+    Private Function LivelloVisibilitaDefault() As Integer
+        Return If(ModalitaAvanzata, 1, 0)
+    End Function
+
+    ''' <summary>The rows drawn again once channels were added.</summary>
+    Private Sub AlarmsEndOfFill()
+        CHANNELS_ALL.Refresh()
+    End Sub
+
+    ''' <summary>The channel's default value written as 0 when its row has none.</summary>
+    Private Sub RiempiDefaultCanale()
+        Dim riga As DataRow = DeviceDataSet.Tables("Channels").Rows(IndiceRecordCanaleCorrenteBase0)
+        If riga.Table.Columns.Contains("Default") AndAlso IsDBNull(riga("Default")) Then riga("Default") = 0
+    End Sub
+
+    ''' <summary>The channel row checked again against the ELF after it took another channel's fields.</summary>
+    Private Sub ValidatoDiConseguenzaAutomatica(ByVal automatica As Boolean, ByVal riga As DataRow, ByVal dati As DataSet, ByVal segna As Boolean)
+        If automatica AndAlso Using_ELF_For_Validation Then AggiornaSimboli(riga)
+    End Sub
+
+    Private Sub AggiornaStatoRigaCanale(ByVal riga As DataRow, ByVal aggiornati As Boolean)
+        If aggiornati Then SetChangedflag(True)
+    End Sub
+
+    ''' <summary>The grid's change events suspended (True) or restored.</summary>
+    Private Sub DisabilitaEventiGriglia(ByVal disabilita As Boolean)
+        bindingEnabled = Not disabilita
+    End Sub
+
+    ''' <summary>The time of the check (data takes it).</summary>
+    Private Function baseEndInit(ByRef data As Date) As String
+        data = Date.Now
+        Return data.ToString
+    End Function
+
+    ''' <summary>Table tabella's rows checked against the device's ELF and the grid shown again.</summary>
+    Private Sub CaricaDB_SuCMemTable(ByVal tempo As String, ByVal domanda As Boolean, ByVal report As Boolean, ByVal tabella As String, ByVal ricarica As Boolean, ByVal segna As Boolean)
+        Dim dataElf As Date
+        If Using_ELF_For_Validation Then ChannelsModule.ValidateElfVariables(ChannelsModule.GetElfFileName(dataElf), domanda, report, tabella, False, segna)
+        AggiornaBindingCanali(ricarica)
+    End Sub
+
+    ''' <summary>The grid's selected channel made current.</summary>
+    Private Sub ScegliLaCategoriaCorrente_Code()
+        AggiornaSelezioneCanali()
+    End Sub
+
+    ''' <summary>Around the links list: the grid's edit ended before it opens (dopo False), the channel shown again after it closes.</summary>
+    Private Sub PreparaFormLink(ByVal conCanale As Boolean, ByVal dopo As Boolean)
+        If Not dopo Then RiportaValoriControlliSuDataRow(CHANNELS_ALL) Else If conCanale Then VisualizzaCanale(IndiceRecordCanaleCorrenteBase0, True)
     End Sub
 
 End Class

@@ -9,7 +9,7 @@ Module ChannelsModule
         If Not DeviceDataSet.Tables.Contains("ELFData") OrElse DeviceDataSet.Tables("ELFData").Rows.Count = 0 Then Return ""
         Dim riga As DataRow = DeviceDataSet.Tables("ELFData").Rows(0)
         Date.TryParse(StringaNonNull(riga, "ELFDate"), elfDate)
-        Return StringaNonNull(riga, "ELFName")
+        Return frmDeviceEditor.GetElfFullPath(StringaNonNull(riga, "ELFName"))
     End Function
 
     ''' <summary>The channels grid shown again with the channels added.</summary>
@@ -51,6 +51,48 @@ Module ChannelsModule
     ''' <summary>The grid's current channel shown in the panel.</summary>
     Public Sub CHANNELS2Form(ByVal griglia As DataGridView)
         If griglia.CurrentRow IsNot Nothing Then GetChannelsControl().VisualizzaCanale(griglia.CurrentRow.Index, True)
+    End Sub
+
+    ''' <summary>The import's ELF is read for its check (the window's load reads it so too).</summary>
+    Public Const PermettiELFConAddressCheck As Boolean = True
+
+    ''' <summary>The variable-name prefixes the ELF reading leaves out (the window's ELF settings).</summary>
+    Public Function ValidationEmpty() As List(Of String)
+        Return frmDeviceEditor.ExcludedPrefixesList()
+    End Function
+
+    ''' <summary>The ELF reading keeps only the window's address ranges.</summary>
+    Public Function CaricaTutteILabelELFSalvandoliInValidation() As Boolean
+        Return frmDeviceEditor.useIncludedAddresses.Checked
+    End Function
+
+    ''' <summary>The address ranges the ELF reading keeps (the window's ELF settings).</summary>
+    Public Function DimensioniCaricamentoELFInElfValidation(ByVal errore As Boolean) As List(Of TALDARIO.ELF.Sections.Dwarf_analyzer.AddressRange)
+        Return frmDeviceEditor.ParseIncludedAddressRanges(errore)
+    End Function
+
+    ''' <summary>The ELF that could not be read named to the user.</summary>
+    Public Sub ElfCheckError(ByVal elfFile As String)
+        MostraMessageBoxConPossibiltaDiCopiareTestoErrore(elfFile)
+    End Sub
+
+    ''' <summary>The grid's edit ended before rows are added to its table.</summary>
+    Public Sub VariableCalibrationValueEndOfFillDataGridView(ByVal griglia As DataGridView)
+        griglia.EndEdit()
+    End Sub
+
+    ''' <summary>The rows of table tabella take address, size and sign from the ELF read for the device (elfFile), where it holds their variable.</summary>
+    Public Sub ValidateElfVariables(ByVal elfFile As String, ByVal domanda As Boolean, ByVal report As Boolean, ByVal tabella As String, ByVal soloCorrente As Boolean, ByVal segna As Boolean)
+        If ElfClassObject Is Nothing OrElse Not System.IO.File.Exists(elfFile) Then Exit Sub
+        For Each riga As DataRow In DeviceDataSet.Tables(tabella).Rows
+            If riga.RowState <> DataRowState.Deleted Then AggiornaSimboli(riga)
+        Next
+        If segna AndAlso DeviceDataSet.Tables(tabella).GetChanges IsNot Nothing Then SetChangedflag(True)
+    End Sub
+
+    ''' <summary>The channels grid's columns fitted to the channels added.</summary>
+    Public Sub DimensionaPaginaSelezioneDevice()
+        GetChannelsControl().CHANNELS_ALL.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.DisplayedCells)
     End Sub
 
 End Module

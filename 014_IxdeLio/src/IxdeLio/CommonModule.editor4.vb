@@ -187,8 +187,8 @@ Partial Module CommonModule
         Return False
     End Function
 
-    ''' <summary>The oscilloscope flag of the variables is offered (where the device's tables have its column).</summary>
-    Public Const COMPANY_007 As Boolean = True
+    ''' <summary>The oscilloscope flag of the variables is offered (where the device's tables have its column); no part of the suite sets it.</summary>
+    Public COMPANY_007 As Boolean
 
 End Module
 End Namespace

@@ -18,12 +18,8 @@ End Class
 
 Partial Module CommonModule
 
-    ''' <summary>The oscilloscope templates are offered when the suite's setting Gestione_interleaving is on.</summary>
-    Public ReadOnly Property Gestione_interleaving_ECT As Boolean
-        Get
-            Return CBool(CalneZa.RegistryUtilityModule.GetJalriRiaSettingRegistryValue("Gestione_interleaving", False))
-        End Get
-    End Property
+    ''' <summary>The oscilloscope row of the special functions is shown when interleaving is managed; no part of the suite sets it.</summary>
+    Public Gestione_interleaving_ECT As Boolean
 
     ''' <summary>A dialog of the editor given room for its layout: it may grow but not shrink below its designed size.</summary>
     Public Sub Carico_impostazioni_form_da_ridimensionare(ByVal finestra As Form, ByVal nome As String)

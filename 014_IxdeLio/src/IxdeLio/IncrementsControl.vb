@@ -67,7 +67,7 @@ Public Class IncrementsControl
         DeviceDataSet.Tables(IncrementsTable).Rows.Add(nuovaRiga)
         ' Count - 1 selects the new row as long as the binding source lists rows in table order.
         GetIncrementsControl().IncrementsNavigator.BindingSource.Position = DeviceDataSet.Tables(IncrementsTable).Rows.Count - 1
-        AggiornaItemsDaRules()
+        AggiornaListaIncrementCollegati()
         SetChangedflag(True)
         frmDeviceEditor.MakeSaveButtonsAvailable(False)
         AggiornaStatoPulsanti()
@@ -215,7 +215,7 @@ Public Class IncrementsControl
             results(0).Item("ID") = nome_Increment
             results(0).EndEdit()
             SetChangedflag(True)
-            AggiornaItemsDaRules()
+            AggiornaListaIncrementCollegati()
         End If
 
         ' Persisted once, after all rows are edited.
@@ -261,7 +261,7 @@ Public Class IncrementsControl
 
             SetChangedflag(True)
             frmDeviceEditor.MakeSaveButtonsAvailable(False)
-            AggiornaItemsDaRules()
+            AggiornaListaIncrementCollegati()
             AggiornaListaIncrementCollegati()
 
             ' Runs last, so Delete and the editors are disabled once the final row is gone.

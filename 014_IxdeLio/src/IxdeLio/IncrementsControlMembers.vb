@@ -42,6 +42,14 @@ Partial Public Class IncrementsControl
         Return proposto
     End Function
 
+    ''' <summary>An object moved to another increment: the list of the increment's objects is drawn again once all are moved, nothing more per object.</summary>
+    Private Sub AggiornaItemsDaRules_remover(ByVal oggetto As DataRow)
+    End Sub
+
+    Private Sub SetQuotaItemInizio_Rules(ByVal aggiungi As Boolean, ByVal oggetto As DataRow, ByVal dati As DataSet, ByVal segna As Boolean)
+        If segna Then SetChangedflag(True)
+    End Sub
+
 End Class
 
 Partial Module CommonModule

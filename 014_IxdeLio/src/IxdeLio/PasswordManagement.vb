@@ -16,5 +16,14 @@ Module PasswordManagement
         If accetta AndAlso modificato Then riga.AcceptChanges()
     End Sub
 
+    ''' <summary>The logger period stored for the channel: the position chosen in the bar's period list.</summary>
+    Public Function CodifyLoggerMaxPer(ByVal indice As Short) As Short
+        Return indice
+    End Function
+
+    ''' <summary>The channel's multiplication factor has no field of its own in the device: nothing is computed (nothing hands its handler an event).</summary>
+    Public Sub ComputeMFactor()
+    End Sub
+
 End Module
 End Namespace

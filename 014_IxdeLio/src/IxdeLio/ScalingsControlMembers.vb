@@ -66,6 +66,15 @@ Partial Public Class ScalingsControl
         AggiornaListaScaling()
     End Sub
 
+    ''' <summary>A channel's row changed by a panel: the device marked changed (the device's rows carry no checksum of their own).</summary>
+    Private Sub UpdateChannelCheckSum(ByVal segna As Boolean, ByVal riga As DataRow, ByVal dati As DataSet, ByVal accetta As Boolean)
+        If segna AndAlso riga.RowState <> DataRowState.Unchanged Then SetChangedflag(True)
+    End Sub
+
+    Private Sub UpdateVirtualChannelCheckSum(ByVal segna As Boolean, ByVal riga As DataRow, ByVal dati As DataSet, ByVal accetta As Boolean)
+        UpdateChannelCheckSum(segna, riga, dati, accetta)
+    End Sub
+
 End Class
 
 Partial Module CommonModule

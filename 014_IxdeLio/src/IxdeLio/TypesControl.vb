@@ -408,9 +408,9 @@ Public Class TypesControl
         'Seconda colonna = colonna MOSTRATA
         mFrm.My_ColumnNamesToShowInTheVariableList = New String(2, 1) {}
         mFrm.My_ColumnNamesToShowInTheVariableList(0, 0) = "Name"
-        mFrm.My_ColumnNamesToShowInTheVariableList(0, 1) = TraduciCampoClasse("ELFVar", "Name")
+        mFrm.My_ColumnNamesToShowInTheVariableList(0, 1) = NomeCampoTradotto("ELFVar", "Name")
         mFrm.My_ColumnNamesToShowInTheVariableList(1, 0) = "Address"
-        mFrm.My_ColumnNamesToShowInTheVariableList(1, 1) = TraduciCampoClasse("ELFVar", "Address")
+        mFrm.My_ColumnNamesToShowInTheVariableList(1, 1) = NomeCampoTradotto("ELFVar", "Address")
 
         mFrm.CaricaValori()
         Dim Flag_TrovatoFullMatch As Boolean

@@ -1076,7 +1076,7 @@ Public Class VirtualChannelsControl
                     If GroupIDFound = False Then
                         Select_and_Scroll_first_Row(VIRTUALCHANNELS_ALL)
 
-                        MoveCurrentRowBetweenGridsAndCloneInOpposite(VirtualChannelsNavigator, VIRTUALCHANNELS_Groups, GroupIDToAdd, "")
+                        ModifyVarGroupLink(VirtualChannelsNavigator, VIRTUALCHANNELS_Groups, GroupIDToAdd, "")
 
                         ' The unlink button follows whether any linked group is still selected.
                         VIRTUALCHANNELS_eliminaLinkAGruppo.Enabled = (VIRTUALCHANNELS_Groups.SelectedRows.Count > 0)
@@ -1096,7 +1096,7 @@ Public Class VirtualChannelsControl
                     Select_and_Scroll_first_Row(VIRTUALCHANNELS_ALL)
 
                     ' Only the row of the first selected cell is unlinked.
-                    MoveCurrentRowBetweenGridsAndCloneInOpposite(VirtualChannelsNavigator, VIRTUALCHANNELS_Groups, "", CStr(VIRTUALCHANNELS_Groups.Rows(VIRTUALCHANNELS_Groups.SelectedCells(0).RowIndex).Cells("ID").Value))
+                    ModifyVarGroupLink(VirtualChannelsNavigator, VIRTUALCHANNELS_Groups, "", CStr(VIRTUALCHANNELS_Groups.Rows(VIRTUALCHANNELS_Groups.SelectedCells(0).RowIndex).Cells("ID").Value))
 
                     VIRTUALCHANNELS_eliminaLinkAGruppo.Enabled = (VIRTUALCHANNELS_Groups.SelectedRows.Count > 0)
                     Carica_RIGHE_DATAGRAND_ORDINABILE(VIRTUALCHANNELS_ALL)
