@@ -97,10 +97,11 @@ Partial Module CommonModule
         End Get
     End Property
 
-    ''' <summary>The ASAP3 names are shown for a device whose channels carry them.</summary>
+    ''' <summary>The ASAP3 names are shown while the suite's ASAP tool is enabled (the main menu's setting ASAPMenu/Enabled = 1).</summary>
     Public ReadOnly Property Asap3Abilitato As Boolean
         Get
-            Return DeviceDataSet.Tables.Contains("Channels") AndAlso DeviceDataSet.Tables("Channels").Columns.Contains("ASAPName")
+            Dim trovato As Boolean
+            Return SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "ASAPMenu", "Enabled", trovato).Trim = "1"
         End Get
     End Property
 
