@@ -27,6 +27,12 @@ Partial Friend Class frmDeviceEditor
         AziendaDeviceModified(True)
     End Sub
 
+    ''' <summary>A row of a device table changed by a panel: the device changed, Save offered.</summary>
+    Public Sub SetEditedFromRow(ByVal row As DataRow)
+        AziendaDeviceModified(True)
+        MakeSaveButtonsAvailable(False)
+    End Sub
+
     ''' <summary>The window's and the panels' handlers run (True) or stand still while the code fills the controls.</summary>
     Public Sub SetEventsEnabled(ByVal enabled As Boolean)
         StartupModule.ApplicationReady = enabled
