@@ -83,7 +83,7 @@ Module ChannelsModule
 
     ''' <summary>The rows of table tabella take address, size and sign from the ELF read for the device (elfFile), where it holds their variable.</summary>
     Public Sub ValidateElfVariables(ByVal elfFile As String, ByVal domanda As Boolean, ByVal report As Boolean, ByVal tabella As String, ByVal soloCorrente As Boolean, ByVal segna As Boolean)
-        If ElfClassObject Is Nothing OrElse Not System.IO.File.Exists(elfFile) Then Exit Sub
+        If ElfClassObject Is Nothing OrElse Not ElfClassObject.ElfIsLoaded OrElse Not System.IO.File.Exists(elfFile) Then Exit Sub
         For Each riga As DataRow In DeviceDataSet.Tables(tabella).Rows
             If riga.RowState <> DataRowState.Deleted Then AggiornaSimboli(riga)
         Next
