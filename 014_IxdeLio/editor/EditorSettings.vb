@@ -69,5 +69,15 @@ Module ElfData
     End Function
 
 End Module
+''' <summary>The panels' edit switch: editing is off when the device list does not let this device be changed.</summary>
+Module FunctionModule
+
+    Public ReadOnly Property EditModeOff As Boolean
+        Get
+            Return Not ModificaAbilitata
+        End Get
+    End Property
+
+End Module
 End Namespace
 #End If
