@@ -97,10 +97,11 @@ Partial Module CommonModule
         End Get
     End Property
 
-    ''' <summary>The ASAP3 names are shown for a device whose channels carry them.</summary>
+    ''' <summary>The ASAP3 names are shown while the suite's ASAP tool is enabled (the main menu's setting ASAPMenu/Enabled = 1).</summary>
     Public ReadOnly Property Asap3Abilitato As Boolean
         Get
-            Return DeviceDataSet.Tables.Contains("Channels") AndAlso DeviceDataSet.Tables("Channels").Columns.Contains("ASAPName")
+            Dim trovato As Boolean
+            Return SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "ASAPMenu", "Enabled", trovato).Trim = "1"
         End Get
     End Property
 
@@ -187,8 +188,8 @@ Partial Module CommonModule
         Return False
     End Function
 
-    ''' <summary>The oscilloscope flag of the variables is offered (where the device's tables have its column).</summary>
-    Public Const COMPANY_007 As Boolean = True
+    ''' <summary>The oscilloscope flag of the variables is offered (where the device's tables have its column); no part of the suite sets it.</summary>
+    Public COMPANY_007 As Boolean
 
 End Module
 End Namespace
