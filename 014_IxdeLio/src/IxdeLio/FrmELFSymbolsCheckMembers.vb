@@ -33,13 +33,21 @@ Partial Public Class FrmELFSymbolsCheck
     ''' <summary>The Type the form gives a cuboid or another table's variable (nothing sets another).</summary>
     Private myObjectType As Integer
 
-    ''' <summary>The grid's column widths and order kept in the settings under the list's name (section ELFObjectList).</summary>
+    ''' <summary>The list's search filter (its table's row filter) kept in the settings under the list's name (section ELFObjectList).</summary>
+    Private Sub SalvaFiltroRicerca(ByVal nome As String, ByVal griglia As DataGridView)
+        SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "ELFObjectList", nome, CurrentTable.DefaultView.RowFilter, False, True)
+    End Sub
+
+    ''' <summary>The list's search filter saved under its name put back on the reloaded table.</summary>
     Private Sub ValidationList(ByVal nome As String, ByVal griglia As DataGridView)
-        Dim stato As New System.Text.StringBuilder
-        For Each colonna As DataGridViewColumn In griglia.Columns
-            stato.Append(colonna.Name).Append("=").Append(colonna.DisplayIndex).Append(",").Append(colonna.Width).Append(";")
-        Next
-        SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "ELFObjectList", nome, stato.ToString)
+        Dim trovato As Boolean
+        Dim filtro As String = SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "ELFObjectList", nome, trovato)
+        If Not trovato OrElse filtro = CurrentTable.DefaultView.RowFilter Then Exit Sub
+        Try
+            CurrentTable.DefaultView.RowFilter = filtro
+        Catch ex As EvaluateException
+            CurrentTable.DefaultView.RowFilter = ""
+        End Try
     End Sub
 
     ''' <summary>The breakpoint counts' added values follow the counts where they are not fixed at 0 (see DisplayDimensions).</summary>

@@ -53,7 +53,7 @@ Partial Public Class FrmELFSymbolsCheck
     End Sub
     Private Sub frmELFSymbolsCheck_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' 20080724
-        ValidationList("ValidationList", CurrentTableGrid)
+        SalvaFiltroRicerca("ValidationList", CurrentTableGrid)
     End Sub
 
     ' Parte eseguito alla pressione di un tasto
