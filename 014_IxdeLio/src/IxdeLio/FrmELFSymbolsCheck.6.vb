@@ -106,7 +106,7 @@ Partial Public Class FrmELFSymbolsCheck
                 IsCalibration = False
                 IsCalibrationTable = False
         End Select
-        RowRugIndex = TableModule.AddSymbolRow(CurrentTable, "", "", "", "", "", 1, 1, "", "", IndiceSezione, 0.0, "", 0, 1, False, 0, True, "", IsCalibration, IsCalibrationTable, False, False)
+        RowRugIndex = CaricaRecord(CurrentTable, "", "", "", "", "", 1, 1, "", "", IndiceSezione, 0.0, "", 0, 1, False, 0, True, "", IsCalibration, IsCalibrationTable, False, False)
         CurrentTable.AcceptChanges()
         ' The two image arrays hold one byte per table row. They are rebuilt after every add or
         ' delete so their length matches the row count.
@@ -141,7 +141,7 @@ Partial Public Class FrmELFSymbolsCheck
                 Dim NomeSimbolo As String = CStr(Riga.Cells("FactoryName").Value)
                 ' Protected symbols are never deleted. They are only collected so they can be
                 ' named in the warning below.
-                If Not GlobalModule.IsProtectedName(NomeSimbolo) Then
+                If Not CalibrationValueProxy.VerificaSeRecordEModificabile(NomeSimbolo) Then
                     RigheDaEliminare.Add(Riga)
                 Else
                     NomiProtetti.Add(NomeSimbolo)

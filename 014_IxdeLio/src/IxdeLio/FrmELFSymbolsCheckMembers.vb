@@ -90,7 +90,7 @@ Partial Public Class FrmELFSymbolsCheck
     End Sub
 
     ''' <summary>
-    ''' An ELF variable added to the table as a row: its name (factory and ASAP names), address, element size,
+    ''' An ELF variable (or an empty row the Add button asks for) added to the table as a row: its name (factory and ASAP names), address, element size,
     ''' size, type and ELF sign; the other fields take their defaults. Returns the new row's index.
     ''' </summary>
     Private Function CaricaRecord(ByVal tabella As DataTable, ByVal nome As String, ByVal indirizzo As String, ByVal nomeAsap As String, ByVal descrizione As String, ByVal unita As String,
@@ -112,23 +112,7 @@ Partial Public Class FrmELFSymbolsCheck
         Public Shared CurrentSectionIndex As Integer
     End Class
 
-    ''' <summary>The symbol row adder: a row added as the ELF list adds its variables (the open form's CaricaRecord).</summary>
-    Private NotInheritable Class TableModule
-        Public Shared Function AddSymbolRow(ByVal tabella As DataTable, ByVal nome As String, ByVal indirizzo As String, ByVal nomeAsap As String, ByVal descrizione As String, ByVal unita As String,
-                                  ByVal nByteSingleValue As Integer, ByVal nByte As Integer, ByVal formato As String, ByVal scalatura As String, ByVal tipo As Integer,
-                                  ByVal minimo As Double, ByVal nomeElf As String, ByVal offset As Integer, ByVal conteggio As Integer, ByVal segno As Boolean, ByVal elfVarType As Byte,
-                                  ByVal elf As Boolean, ByVal gruppo As String, ByVal strutturata As Object, ByVal struttura As Boolean, ByVal bloccata As Boolean, ByVal nascosta As Boolean) As Integer
-            Dim modulo As FrmELFSymbolsCheck = Application.OpenForms.OfType(Of FrmELFSymbolsCheck)().First()
-            Return modulo.CaricaRecord(tabella, nome, indirizzo, nomeAsap, descrizione, unita, nByteSingleValue, nByte, formato, scalatura, tipo, minimo, nomeElf, offset, conteggio, segno, elfVarType, elf, gruppo, strutturata, struttura, bloccata, nascosta)
-        End Function
-    End Class
 
-    ''' <summary>Names that may not be deleted from the list: the reference channels of the device's calibrations.</summary>
-    Private NotInheritable Class GlobalModule
-        Public Shared Function IsProtectedName(ByVal nome As String) As Boolean
-            Return CalibrationValueProxy.VerificaSeRecordEModificabile(nome)
-        End Function
-    End Class
 
     ''' <summary>How a row is checked: only checked, nothing rewritten.</summary>
     Private Enum Impostazioni
