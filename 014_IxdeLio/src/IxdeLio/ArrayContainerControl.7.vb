@@ -437,7 +437,7 @@ Partial Public Class ArrayContainerControl
     Private Sub ARRAY_ALL_CellPainting(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellPaintingEventArgs) Handles ARRAY_ALL.CellPainting
         If FunctionModule.EditModeOff Then Exit Sub
 
-        PaintingCellGestione(sender, e)
+        VariablesGrid_CellPainting(sender, e)
 
     End Sub
 
@@ -474,7 +474,7 @@ Partial Public Class ArrayContainerControl
 
         '02/11/06 Possibilità di Marcare una cella anche con il Mouse sopra le pagine precedente/successive
 
-        Call GestioneClickCellaGriglia(CType(sender, DataGridView), e)
+        VariablesGrid_CellMouseClick(sender, e)
 
     End Sub
 

@@ -367,17 +367,7 @@ Partial Public Class ArrayContainerControl
         PopolaGrigliaArray()
     End Sub
 
-    ''' <summary>An array with an error (its ELF name unknown) drawn red.</summary>
-    Private Sub PaintingCellGestione(ByVal sender As Object, ByVal e As DataGridViewCellPaintingEventArgs)
-        If e.RowIndex < 0 OrElse e.RowIndex >= ARRAY_ALL.Rows.Count Then Exit Sub
-        Dim vista As DataRowView = TryCast(ARRAY_ALL.Rows(e.RowIndex).DataBoundItem, DataRowView)
-        If vista IsNot Nothing AndAlso vista.Row.HasErrors Then e.CellStyle.ForeColor = Color.Red
-    End Sub
 
-    ''' <summary>A right click makes the cell current (the context menu acts on its array).</summary>
-    Private Sub GestioneClickCellaGriglia(ByVal griglia As DataGridView, ByVal e As DataGridViewCellMouseEventArgs)
-        If e.Button = MouseButtons.Right AndAlso e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then griglia.CurrentCell = griglia.Rows(e.RowIndex).Cells(e.ColumnIndex)
-    End Sub
 
     ''' <summary>A shared axis used by the record's part (prefisso): its breakpoint count shown on the band.</summary>
     Private Sub RecuperaValoriAssiMixati(ByVal riga As DataRow, ByVal prefisso As String)

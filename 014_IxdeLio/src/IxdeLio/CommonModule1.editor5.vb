@@ -139,5 +139,19 @@ Partial Module CommonModule1
         dimensioneOk = CInt(Val(StringaNonNull(riga, "NByte"))) > 0 OrElse CInt(riga("Type")) = 9
     End Sub
 
+    ''' <summary>A record of a panel's grid with an error (its ELF name unknown) drawn red.</summary>
+    Public Sub VariablesGrid_CellPainting(ByVal sender As Object, ByVal e As DataGridViewCellPaintingEventArgs)
+        Dim griglia As DataGridView = CType(sender, DataGridView)
+        If e.RowIndex < 0 OrElse e.RowIndex >= griglia.Rows.Count Then Exit Sub
+        Dim vista As DataRowView = TryCast(griglia.Rows(e.RowIndex).DataBoundItem, DataRowView)
+        If vista IsNot Nothing AndAlso vista.Row.HasErrors Then e.CellStyle.ForeColor = Color.Red
+    End Sub
+
+    ''' <summary>A right click in a panel's grid makes the cell current (the context menu acts on its record).</summary>
+    Public Sub VariablesGrid_CellMouseClick(ByVal sender As Object, ByVal e As DataGridViewCellMouseEventArgs)
+        Dim griglia As DataGridView = CType(sender, DataGridView)
+        If e.Button = MouseButtons.Right AndAlso e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then griglia.CurrentCell = griglia.Rows(e.RowIndex).Cells(e.ColumnIndex)
+    End Sub
+
 End Module
 End Namespace

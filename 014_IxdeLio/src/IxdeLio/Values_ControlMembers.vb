@@ -398,17 +398,7 @@ Partial Public Class Values_Control
         Return VALUES_ALL.CurrentRow IsNot Nothing
     End Function
 
-    ''' <summary>A record with an error (its ELF name unknown) drawn red.</summary>
-    Private Sub VariablesGrid_CellPainting(ByVal sender As Object, ByVal e As DataGridViewCellPaintingEventArgs)
-        If e.RowIndex < 0 OrElse e.RowIndex >= VALUES_ALL.Rows.Count Then Exit Sub
-        Dim vista As DataRowView = TryCast(VALUES_ALL.Rows(e.RowIndex).DataBoundItem, DataRowView)
-        If vista IsNot Nothing AndAlso vista.Row.HasErrors Then e.CellStyle.ForeColor = Color.Red
-    End Sub
 
-    ''' <summary>A right click makes the cell current (the context menu acts on its record).</summary>
-    Private Sub VariablesGrid_CellMouseClick(ByVal sender As Object, ByVal e As DataGridViewCellMouseEventArgs)
-        If e.Button = MouseButtons.Right AndAlso e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then VALUES_ALL.CurrentCell = VALUES_ALL.Rows(e.RowIndex).Cells(e.ColumnIndex)
-    End Sub
 
 
     ''' <summary>The grid in the table's order (rows by parameter number), its sort dropped.</summary>
