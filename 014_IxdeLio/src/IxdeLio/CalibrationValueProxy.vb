@@ -10,19 +10,11 @@ Namespace IxdeLio
 ''' </summary>
 Public Module CalibrationValueProxy
 
-    ''' <summary>The scaling of the record's part (prefisso), False when it has none or follows a formula.</summary>
-    Private Function ScalaturaRiga(ByVal riga As DataRow, ByVal prefisso As String, ByRef scala As GallaNor.ScaleConverter) As Boolean
-        Dim id As String = StringaNonNull(riga, prefisso & "ScalingID")
-        If id = "" OrElse StringaNonNull(riga, prefisso & "FormulaID") <> "" Then Return False
-        scala = New GallaNor.ScaleConverter
-        Return GetScalingParameters(riga, DeviceDataSet.Tables("CalibrationScalings"), id, scala)
-    End Function
-
     ''' <summary>A physical value typed for the record made the nearest one its stored form can hold (to raw and back).</summary>
     Public Sub ValoreT_to_ValoreV_floating(ByVal prefisso As String, ByVal riga As DataRowView, ByRef valore As Double)
         If riga Is Nothing Then Exit Sub
         Dim g1, o1, g2, o2 As Double
-        If StringaNonNull(riga.Row, prefisso & "FormulaID") <> "" OrElse Not GetScalingParameters(riga, DeviceDataSet.Tables("CalibrationScalings"), StringaNonNull(riga.Row, prefisso & "ScalingID"), g1, o1, g2, o2) Then Exit Sub
+        If StringaNonNull(riga.Row, prefisso & "FormulaID") <> "" OrElse Not GetScalingParameters(riga, DeviceDataSet.Tables("CalibrationScalings"), prefisso & "ScalingID", g1, o1, g2, o2) Then Exit Sub
         Dim nByte As Integer = Math.Max(1, CInt(Val(StringaNonNull(riga.Row, "NByteSingleValue"))))
         Dim segno As Boolean = StringaNonNull(riga.Row, "Signed") = "True"
         valore = Bintoing_X(Ingtobin_X(valore, g1, o1, g2, o2, nByte, segno), g1, o1, g2, o2, nByte, segno)
@@ -42,7 +34,7 @@ Public Module CalibrationValueProxy
     ''' </summary>
     Public Sub CambiaScalingOSoloDecimalsSEPotenzaDello10PassaA123ETroncamentoNELLARIGA(ByVal riga As DataRow)
         Dim g1, o1, g2, o2 As Double
-        If Not riga.Table.Columns.Contains("Var_Format") OrElse StringaNonNull(riga, "Var_FormulaID") <> "" OrElse Not GetScalingParameters(riga, DeviceDataSet.Tables("CalibrationScalings"), StringaNonNull(riga, "Var_ScalingID"), g1, o1, g2, o2) Then Exit Sub
+        If Not riga.Table.Columns.Contains("Var_Format") OrElse StringaNonNull(riga, "Var_FormulaID") <> "" OrElse Not GetScalingParameters(riga, DeviceDataSet.Tables("CalibrationScalings"), "Var_ScalingID", g1, o1, g2, o2) Then Exit Sub
         Dim nByte As Integer = Math.Max(1, CInt(Val(StringaNonNull(riga, "NByteSingleValue"))))
         Dim passo As Double = Math.Abs(Bintoing_X(1, g1, o1, g2, o2, nByte, False) - Bintoing_X(0, g1, o1, g2, o2, nByte, False))
         If passo <= 0 OrElse passo > 1 Then Exit Sub

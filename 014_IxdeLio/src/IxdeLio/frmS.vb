@@ -57,14 +57,15 @@ Module frmS
     ''' <summary>The engineering limits (Min, Max) of each part of a calibration row worked out again from its scaling.</summary>
     Public Sub RicalcolaLimitiRiga(ByVal riga As DataRow)
         For Each prefisso As String In New String() {"Var_", "BreakPoint1_", "BreakPoint2_", "BreakPoint3_"}
+            If Not riga.Table.Columns.Contains(prefisso & "ScalingID") Then Continue For
             Dim idScalatura As String = StringaNonNull(riga, prefisso & "ScalingID")
             If idScalatura = "" OrElse Not riga.Table.Columns.Contains(prefisso & "Min") OrElse ParametroBloccato(riga, prefisso) Then Continue For
             Dim scala As New GallaNor.ScaleConverter
-            If Not GetScalingParameters(riga, DeviceDataSet.Tables("CalibrationScalings"), idScalatura, scala) Then Continue For
-            Dim nByte As Integer = CInt(Val(StringaNonNull(riga, prefisso & "ItemSize")))
+            If Not GetScalingParameters(riga, DeviceDataSet.Tables("CalibrationScalings"), prefisso & "ScalingID", scala) Then Continue For
+            Dim nByte As Integer = CInt(Val(StringaNonNull(riga, If(riga.Table.Columns.Contains(prefisso & "ItemSize"), prefisso & "ItemSize", "NByteSingleValue"))))
             If nByte = 0 Then nByte = 1
             Dim minimo, massimo As Double
-            MinMaxIngCalcolato(scala, nByte, 0, StringaNonNull(riga, prefisso & "Signed") = "True", False, minimo, massimo)
+            MinMaxIngCalcolato(scala, nByte, 0, StringaNonNull(riga, If(riga.Table.Columns.Contains(prefisso & "Signed"), prefisso & "Signed", "Signed")) = "True", False, minimo, massimo)
             riga(prefisso & "Min") = minimo
             riga(prefisso & "Max") = massimo
         Next
