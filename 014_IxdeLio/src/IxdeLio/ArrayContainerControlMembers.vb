@@ -12,15 +12,6 @@ Partial Public Class ArrayContainerControl
         Return CInt(riga("Type"))
     End Function
 
-    ''' <summary>Editing off: the device list does not let this device be changed (the panels' ModificaAbilitata); the handlers then change nothing.</summary>
-    Private NotInheritable Class FunctionModule
-        Public Shared ReadOnly Property EditModeOff As Boolean
-            Get
-                Return Not ModificaAbilitata
-            End Get
-        End Property
-    End Class
-
     ''' <summary>
     ''' The panel's refresh guard and lock (set while it rewrites its fields from a record), the grid's refresh after an
     ''' equispaced change, and the device's memory areas an array's address must fall in.
