@@ -50,6 +50,12 @@ Partial Module CommonModule
         If navigatore.BindingSource Is Nothing Then navigatore.BindingSource = New BindingSource
     End Sub
 
+    ''' <summary>A panel's navigator on table tabella of the device (unless it is on the device's data set already).</summary>
+    Public Sub CollegaNavigatore(ByVal navigatore As BindingNavigator, ByVal tabella As String)
+        If DeviceDataSet Is Nothing OrElse Not DeviceDataSet.Tables.Contains(tabella) Then Exit Sub
+        If navigatore.BindingSource Is Nothing OrElse navigatore.BindingSource.DataSource IsNot DeviceDataSet Then navigatore.BindingSource = New BindingSource(DeviceDataSet, tabella)
+    End Sub
+
     ''' <summary>
     ''' A scaling's ID made from its formula: its four numbers (a point as P, a minus as M) joined by "_", e.g. 1_0_0_1;
     ''' for a limits scaling (tipo 2) the limit type in front.
@@ -91,10 +97,11 @@ Partial Module CommonModule
         End Get
     End Property
 
-    ''' <summary>The ASAP3 names are shown for a device whose channels carry them.</summary>
+    ''' <summary>The ASAP3 names are shown while the suite's ASAP tool is enabled (the main menu's setting ASAPMenu/Enabled = 1).</summary>
     Public ReadOnly Property Asap3Abilitato As Boolean
         Get
-            Return DeviceDataSet.Tables.Contains("Channels") AndAlso DeviceDataSet.Tables("Channels").Columns.Contains("ASAPName")
+            Dim trovato As Boolean
+            Return SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "ASAPMenu", "Enabled", trovato).Trim = "1"
         End Get
     End Property
 
@@ -172,6 +179,17 @@ Partial Module CommonModule
         Next
         gruppi.DataSource = collegati
     End Sub
+
+    ''' <summary>True when a scaling has the ID given (letter case aside); id then takes its ID as written.</summary>
+    Public Function FindScalingID(ByRef id As String) As Boolean
+        For Each scalatura As DataRow In DeviceDataSet.Tables("CalibrationScalings").Rows
+            If scalatura.RowState <> DataRowState.Deleted AndAlso String.Equals(StringaNonNull(scalatura, "ID"), id, StringComparison.OrdinalIgnoreCase) Then id = StringaNonNull(scalatura, "ID") : Return True
+        Next
+        Return False
+    End Function
+
+    ''' <summary>The oscilloscope flag of the variables is offered (where the device's tables have its column); no part of the suite sets it.</summary>
+    Public COMPANY_007 As Boolean
 
 End Module
 End Namespace

@@ -102,7 +102,7 @@ Partial Friend Class frmDeviceEditor
         'Caricamento classe elf 
         Dim ErrorString As String = ""
         Dim ErrorNumber As Long
-        Dim resultBool As Boolean = ElfClassObject.LoadElfForValidation(EnableAutomaticValidation, [ELFName], ExcludedPrefixesList(), useIncludedAddresses.Checked, ParseIncludedAddressRanges(False), GetElfInfo(DeviceDataSet), "", 0, ErrorString, ErrorNumber)
+        Dim resultBool As Boolean = ElfClassObject.LoadElfForValidation(EnableAutomaticValidation, [ELFName], ExcludedPrefixesList(), useIncludedAddresses.Checked, ParseIncludedAddressRanges(False), ElfData.GetElfCache(DeviceDataSet), "", 0, ErrorString, ErrorNumber)
         Dim UnitIndexAggiornato As Boolean
 
         If resultBool Then
@@ -160,7 +160,7 @@ Partial Friend Class frmDeviceEditor
                     SharedVars.ECTDevicesXMLClassObj.MyWriteXML_device_DeviceFileName(Me, SharedVars.MyRemotableDatabaseManagementInterfaceObj, DeviceDataSet, SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice), SharedVars.ECTDevicesXMLClassObj.GetDevice_BaseNameFromDeviceDatabaseIndex(extern_shared_IndiceDevice), DeviceIsEncrypted, False, False, "", False, False)
 
                     '6) SQL solo x Descrizione; riassegnare SOLO x solo x Descrizione 
-                    SharedVars.ECTDevicesXMLClassObj.LoadDeviceList(Me, SharedVars.MyRemotableDatabaseManagementInterfaceObj, ConnectionString, IxdeLio.EditorElaborazioneTabCanModule.GetELFCodesAndPaths(), False, False, DbAbsName)
+                    SharedVars.ECTDevicesXMLClassObj.LoadDeviceList(Me, SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, "IxdeLio2", False, False, False)
                     'ripristino extern_shared_IndiceDevice(geloso!!!)
                     For k As Integer = 0 To SharedVars.ECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows.Count - 1
                         If UCase(CStr(SharedVars.ECTDevicesXMLClassObj.DevicesDataSet.Tables("Devices").Rows(k)("DeviceName"))) = UCase(DeviceDataSet.DataSetName) Then
@@ -284,7 +284,7 @@ Partial Friend Class frmDeviceEditor
 
         '*** reset ClearAll(); rimanda AcceptChanges() e Dispose() ***
         DeviceDataSet.AcceptChanges()
-        CurrProject.Dispose()
+        DeviceDataSet.Dispose()
         Call SetChangedflag(False)
         Call SendDebugMessage(3, "SAVESC2" & Str(My.Computer.Clock.TickCount / 1000))
 
