@@ -34,6 +34,7 @@ Public Class MelriZaRuntimeTests
         KnobController.ConnectionMode = 1
         KnobController.TcpPort = port
         KnobController.IsDataValid = False
+        KnobController.ResetReplyReceived()
         ' The host raises its events on the thread that made it; this thread only polls, as the
         ' main window's timer does, so the events are raised where they arrive.
         Dim context As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
