@@ -182,7 +182,7 @@ Partial Friend Class frmDeviceEditor
     End Sub
 
     ''' <summary>The ELF read for the device's validation with the window's ELF settings; its variables then fill the ELF lists.</summary>
-    Private Sub OpenElf_DialogConfirmation(ByVal elfFile As String, ByVal checkSumEnabled As Boolean, ByVal elfEcuComp As Boolean, ByVal selectedEcuComp As String, ByVal selectedInsideFiles As Boolean, ByVal onlyCheckSumMessage As Boolean)
+    Friend Sub OpenElf_DialogConfirmation(ByVal elfFile As String, ByVal checkSumEnabled As Boolean, ByVal elfEcuComp As Boolean, ByVal selectedEcuComp As String, ByVal selectedInsideFiles As Boolean, ByVal onlyCheckSumMessage As Boolean)
         If ElfClassObject Is Nothing Then ElfClassObject = New IxdeLio.ElfClass
         Dim errorText As String = ""
         Dim errorNumber As Long

@@ -1,0 +1,55 @@
+Namespace CommonForms
+''' <summary>
+''' The device editor window's reload after the special functions (SpeTabManToolStripMenuItem_Click): the ELF
+''' read again, the views of what the special functions change (the general page, the ELF settings, the CAN-id
+''' list, the descriptors' selector columns, the channels) shown again from the device, and each array panel
+''' bound again to its table. Each step works on the window (frmDeviceEditor) and its panels.
+''' </summary>
+Module u7m9xa00ThIPqItsxYvl
+
+    ''' <summary>The ELF fileName (its name as the device keeps it) read again for the device, with the window's ELF settings.</summary>
+    Public Sub kXi00o4NgEx(ByVal fileName As String, ByVal checkSumEnabled As Boolean, ByVal elfEcuComp As Boolean, ByVal selectedEcuComp As String, ByVal selectedInsideFiles As Boolean, ByRef onlyCheckSumMessage As Boolean)
+        frmDeviceEditor.OpenElf_DialogConfirmation(frmDeviceEditor.GetElfFullPath(fileName), checkSumEnabled, elfEcuComp, selectedEcuComp, selectedInsideFiles, onlyCheckSumMessage)
+    End Sub
+
+    ''' <summary>The general page's kernel boxes shown again.</summary>
+    Public Sub AvY06hwi2l8()
+        frmDeviceEditor.RefreshKernelForm()
+    End Sub
+
+    ''' <summary>The ELF's fields of the general page shown again (ELFData).</summary>
+    Public Sub Bif069229tI()
+        frmDeviceEditor.ValorizzaDatiELF()
+    End Sub
+
+    ''' <summary>The CAN-id list shown again (CAN_Id_List).</summary>
+    Public Sub Qtk06K1eMpV()
+        frmDeviceEditor.CanIDs()
+    End Sub
+
+    ''' <summary>The descriptors' panel shown again on CalibrationTypes, whose selector columns may have come or gone.</summary>
+    Public Sub zfB06N7DLIe()
+        Dim navigatore As BindingNavigator = GetTypesControl().TypesNavigator
+        CollegaNavigatore(navigatore, "CalibrationTypes")
+        If navigatore.BindingSource IsNot Nothing Then navigatore.BindingSource.ResetBindings(True)
+    End Sub
+
+    ''' <summary>The channels' grid filled again.</summary>
+    Public Sub IIJ06Sw22DP()
+        GetChannelsControl().RiempiDataGridCanali()
+    End Sub
+
+    ''' <summary>An array panel's navigator and grid bound to its table of the device, as the other panels bind theirs.</summary>
+    Public Sub jPD06xRRjnQ(ByVal pannello As ArrayContainerControl, ByVal tabella As DataTable)
+        If tabella Is Nothing Then Exit Sub
+        CollegaNavigatore(pannello.MyNavigator, tabella.TableName)
+        pannello.ARRAY_ALL.DataSource = pannello.MyNavigator.BindingSource
+    End Sub
+
+    ''' <summary>The window's pages drawn again.</summary>
+    Public Sub qEA0QXFTqKd()
+        frmDeviceEditor.MainTabs.Refresh()
+    End Sub
+
+End Module
+End Namespace
