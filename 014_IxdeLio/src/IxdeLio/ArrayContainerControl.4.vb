@@ -298,7 +298,7 @@ Partial Public Class ArrayContainerControl
                                                             Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
                                         ' In this branch Exportable (item 60) is not refreshed,
                                         ' and items 7 and 9 get False with a False fifth argument.
-                                        If Not Asap2files_visible Then
+                                        If Not EnableAsap2 Then
                                             'rimuovo exportable e usemaxsize bar e menu
                                             ArrayBar.ChangeItem(7, Nothing, _
                                                                 False, _
@@ -418,7 +418,7 @@ Partial Public Class ArrayContainerControl
         If Navigator_inizializzato Then
             ' The list is filtered only when ASAP2 files are visible. Otherwise it keeps its
             ' previous filter, but item 30 is still refreshed.
-            If Asap2files_visible Then
+            If EnableAsap2 Then
                 ' A DBNull in NbyteSingleValue makes Convert.ToInt32 throw. Sizes other than 1 and
                 ' 2, including 0 and 4, fall to Case Else and get the 1-byte and 2-byte IDs
                 ' together.

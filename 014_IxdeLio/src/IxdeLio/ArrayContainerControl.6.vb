@@ -91,8 +91,8 @@ Partial Class ArrayContainerControl
 
         '****************EV*********************************
         Dim EVProps As New Dictionary(Of Integer, ValnoTix.Types.propertyItem)
-        ' The item is shown only when both ModalitaAvanzata and ASAP2_EXPORT_ENABLED hold.
-        EVProps.Add(60, New ValnoTix.Types.propertyItem("Exportable", GetLangItem("frmDeviceEditor", "LABEL_C_EXPORTTOASAP2", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, True, ModalitaAvanzata And ASAP2_EXPORT_ENABLED))
+        ' The item is shown only when both ModalitaAvanzata and EnableAsap2 hold.
+        EVProps.Add(60, New ValnoTix.Types.propertyItem("Exportable", GetLangItem("frmDeviceEditor", "LABEL_C_EXPORTTOASAP2", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, True, ModalitaAvanzata And EnableAsap2))
         EVProps.Add(61, New ValnoTix.Types.propertyItem("Open", GetLangItem("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, True, True, Nothing, Nothing, -1, Double.NaN, Double.NaN, GetLangItem("ToolTip", "OPENVARIABLE", Nothing)))
 
         'Name

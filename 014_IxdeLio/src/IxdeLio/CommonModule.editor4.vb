@@ -191,5 +191,8 @@ Partial Module CommonModule
     ''' <summary>The oscilloscope flag of the variables is offered (where the device's tables have its column); no part of the suite sets it.</summary>
     Public COMPANY_007 As Boolean
 
+    ''' <summary>The ASAP2 export is offered: the window's ASAP2 item and the objects' Exportable flag (the panels' ASAP2_version_5, ASAP2_EXPORT_ENABLED, Asap2files_visible).</summary>
+    Public EnableAsap2 As Boolean = True
+
 End Module
 End Namespace

@@ -247,9 +247,6 @@ Partial Friend Class frmDeviceEditor
 
     ' ---- the general page's helpers ----
 
-    ''' <summary>The ASAP2 export is offered (ELF-oriented devices show its button).</summary>
-    Private EnableAsap2 As Boolean = True
-
     ''' <summary>The notes of the device: the window holds no notes database to connect.</summary>
     Private Sub ConnettiDBAnnotazioni()
     End Sub

@@ -3,7 +3,8 @@ Namespace CommonForms
 ''' The device editor window's reload after the special functions (SpeTabManToolStripMenuItem_Click): the ELF
 ''' read again, the views of what the special functions change (the general page, the ELF settings, the CAN-id
 ''' list, the descriptors' selector columns, the channels) shown again from the device, and each array panel
-''' bound again to its table. Each step works on the window (frmDeviceEditor) and its panels.
+''' bound again to its table. Each step works on the window (frmDeviceEditor) and its panels. The ELF symbols
+''' form's style and its row in edit (ImpostaStile, ImpostaRigaInModifica and ReimpostaRigaInModifica in its second copy).
 ''' </summary>
 Module u7m9xa00ThIPqItsxYvl
 
@@ -49,6 +50,27 @@ Module u7m9xa00ThIPqItsxYvl
     ''' <summary>The window's pages drawn again.</summary>
     Public Sub qEA0QXFTqKd()
         frmDeviceEditor.MainTabs.Refresh()
+    End Sub
+
+    ''' <summary>The form given the editor's style (ImpostaStile).</summary>
+    Public Sub nkr06t1a8X4(ByVal form As Form)
+        ImpostaControllo(form)
+    End Sub
+
+    ''' <summary>The grid's row in edit and its first shown row, kept while the row is written (ImpostaRigaInModifica).</summary>
+    Private RigaInModifica As Integer = -1
+    Private PrimaRigaVisibile As Integer = -1
+
+    Public Sub hSN06bhGPyh(ByVal griglia As DataGridView)
+        RigaInModifica = If(griglia.CurrentRow Is Nothing, -1, griglia.CurrentRow.Index)
+        PrimaRigaVisibile = griglia.FirstDisplayedScrollingRowIndex
+    End Sub
+
+    ''' <summary>The kept row made current again and scrolled to where it was (ReimpostaRigaInModifica).</summary>
+    Public Sub XQ306RhXt9d(ByVal griglia As DataGridView)
+        If RigaInModifica < 0 OrElse RigaInModifica >= griglia.Rows.Count OrElse griglia.FirstDisplayedCell Is Nothing Then Exit Sub
+        griglia.CurrentCell = griglia.Rows(RigaInModifica).Cells(griglia.FirstDisplayedCell.ColumnIndex)
+        If PrimaRigaVisibile >= 0 AndAlso PrimaRigaVisibile < griglia.Rows.Count Then griglia.FirstDisplayedScrollingRowIndex = PrimaRigaVisibile
     End Sub
 
 End Module
