@@ -185,6 +185,8 @@ namespace DevComponents.DotNetBar
 
         protected TabHost()
         {
+            // Forms set a tab control's background to Transparent, as the library's controls allow.
+            SetStyle(ControlStyles.SupportsTransparentBackColor, true);
             Controls.Add(Header);
         }
         protected abstract SubItemsCollection HostItems { get; }

@@ -140,8 +140,6 @@ Partial Friend Class frmDeviceEditor
 
         If ModificationDeviceSettings Then AziendaDeviceModified(True)
 
-        RefreshKernelForm()
-
         WriteLog("caricamento - entro in form", False)
 
         'Entro in form
@@ -212,6 +210,8 @@ Partial Friend Class frmDeviceEditor
         KernelCombo.Items.Clear()
         KernelCombo.Items.Add(GetLangItem(Me.Name, "KERNEL1", Nothing))
         KernelCombo.Items.Add(GetLangItem(Me.Name, "KERNEL2", Nothing))
+        ' The kernel boxes shown once the kernel list holds its two items.
+        RefreshKernelForm()
         salvaToolStripMenuItem.Text = GetLangItem(Me.Name, "BUTTON_CMD2", Nothing) 'SAVE
         validaIstantaneo.Text = GetLangItem(Me.Name, "BUTTON_CMD10", Nothing) 'VALIDATE
         validaIstantaneo.ToolTipText = GetLangItem("ToolTip", "VALIDATE", Nothing)
