@@ -669,5 +669,11 @@ Partial Public Class CalibC
         Dim saved As Boolean
         App.Calibration.CalibrationGridHelper.SaveCalibrationFile(AppForms.AppRoot.MainForms.MainWindow, myWindowIndex, False, saved)
     End Sub
+
+    ''' <summary>Print: the print, preview and report form, on this window's calibration.</summary>
+    Private Sub Printmenu2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Printmenu2.Click
+        AppState.CalibrationGlobals.SelectedIndex = myWindowIndex
+        My.Forms.PrintSetupForm.ShowDialog(AppForms.AppRoot.MainForms.MainWindow)
+    End Sub
 End Class
 End Namespace
