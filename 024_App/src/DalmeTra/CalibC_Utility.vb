@@ -670,6 +670,11 @@ Partial Public Class CalibC
         App.Calibration.CalibrationGridHelper.SaveCalibrationFile(AppForms.AppRoot.MainForms.MainWindow, myWindowIndex, False, saved)
     End Sub
 
+    ''' <summary>The notes of the calibration, edited in MelvaFen.exe.</summary>
+    Private Sub note_su_tabella_GO_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles note_su_tabella_GO.Click
+        CalibrationEditor2.CalibrationFormHelper.EditNotesInRtfEditor(myWindowIndex)
+    End Sub
+
     ''' <summary>Print: the print, preview and report form, on this window's calibration.</summary>
     Private Sub Printmenu2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Printmenu2.Click
         AppState.CalibrationGlobals.SelectedIndex = myWindowIndex
