@@ -42,8 +42,8 @@ Public Class DalmeTraFileTests
     <Fact>
     Public Sub AChecksumThatDoesNotMatchIsReportedAndSavingWritesTheRightOne()
         DalmeTraDevice.UseCalibrationDevice(checksum:=True)
-        ' XOR of the words 0x0201 ... 0x0E0D is 0x000F; the file holds 0.
-        File.WriteAllText("MAP.TAB", "1 2 3 4 5 6 7 8 9 10 11 12 13 14 0 0" & vbCrLf)
+        ' XOR of the words 0x0201 ... 0x0B07 is 0x0505; the file holds 0.
+        File.WriteAllText("MAP.TAB", "1 2 3 4 5 6 7 8 9 10 11 12 7 11 0 0" & vbCrLf)
         Dim opened As Boolean
         Assert.Equal({"The checksum doesn't match."}, Opening("MAP.TAB", opened))
         Assert.True(opened)
@@ -51,7 +51,7 @@ Public Class DalmeTraFileTests
 
         Dim cancelled As Boolean
         App.Calibration.CalibrationGridHelper.SaveCalibrationTableToFile(0, Path.GetFullPath("OUT.BIN"), False, cancelled)
-        Assert.Equal(New Byte() {&HF, 0}, File.ReadAllBytes("OUT.BIN").Skip(14).ToArray())
+        Assert.Equal(New Byte() {5, 5}, File.ReadAllBytes("OUT.BIN").Skip(14).ToArray())
         Assert.Equal({}, Opening("OUT.BIN", opened))
     End Sub
 End Class

@@ -120,10 +120,10 @@ Public Class DalmeTraTests
 
     <Fact>
     Public Sub CalibrationOpensFromTabAndSavesAsTabxBinAndS19ByExtension()
-        ' The table's 16 bytes are all described (its last two the checksum, which matches).
+        ' The table's 16 bytes are all described (its last two the checksum, 0 as the words' XOR is).
         DalmeTraDevice.UseCalibrationDevice(checksum:=True)
-        File.WriteAllText("MAP.TAB", "   1   2   3   4   5   6   7   8" & vbCrLf & "   9  10  11  12  13  14  15   0" & vbCrLf)
-        Dim expected As Byte() = {1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12, 13, 14, 15, 0}
+        File.WriteAllText("MAP.TAB", "   1   2   3   4   5   6   7   8" & vbCrLf & "   9  10  11  12   2  14   0   0" & vbCrLf)
+        Dim expected As Byte() = {1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12, 2, 14, 0, 0}
         Assert.Equal(expected, DalmeTraDevice.Opened("MAP.TAB"))
         ' Each saved file, opened again through File open (with no question), holds the same table.
         For Each saved As String In {"OUT.TABX", "OUT.BIN", "OUT.S19"}
