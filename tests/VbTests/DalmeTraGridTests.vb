@@ -70,6 +70,26 @@ Public Class DalmeTraGridTests
     End Sub
 
     <Fact>
+    Public Sub OffsetAndGainTypedInTheToolBarOnTheSelectedCellsAndTheirUndo()
+        DalmeTraDevice.UseCalibrationDevice()
+        OpenMap(0)
+        Dim grid As DataGridView = DalmeTraStart.Part(Of DataGridView)(window, "Grid_New")
+        grid.CurrentCell = grid.Rows(1).Cells(1)
+        grid.Rows(2).Cells(2).Selected = True
+        ' Enter in the +/- box adds its value to the selected cells (offset), in the % box its percent (gain).
+        Dim enter As MethodInfo = GetType(ToolStripTextBox).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance)
+        window.correzione_assoluta_valore.Text = "5"
+        enter.Invoke(window.correzione_assoluta_valore, {New KeyEventArgs(Keys.Enter)})
+        Assert.Equal(New Byte() {13, 9, 10, 11, 17, 13}, Values())
+        window.correzione_percentuale_valore.Text = "50"
+        enter.Invoke(window.correzione_percentuale_valore, {New KeyEventArgs(Keys.Enter)})
+        ' The percent of each cell's value as opened: 13 + 4 and 17 + 6.
+        Assert.Equal(New Byte() {17, 9, 10, 11, 23, 13}, Values())
+        Click("BUTTON09")
+        Assert.Equal(New Byte() {8, 9, 10, 11, 12, 13}, Values())
+    End Sub
+
+    <Fact>
     Public Sub EnterInTheGridSetsTheCellsValueTyped()
         DalmeTraDevice.UseCalibrationDevice()
         OpenMap(0)

@@ -95,7 +95,7 @@ Partial Module CalibrationFormHelper
                     CalibrationGlobals.Calibrations(e).selchange_proibito = False
                 End If
 
-            Case "BUTTON03", "BUTTON303"
+            Case "BUTTON03", "BUTTON303", "correzione_assoluta_valore", "correzione_percentuale_valore", "Valore_input_diretto"
 
                 'BUTTON303 ZERO ADC STEP CAIL4-20
                 '---------------------------------------------------------------
@@ -133,6 +133,9 @@ Partial Module CalibrationFormHelper
                     Dim Posizione_parametro_ As Integer
                     If m = "BUTTON303" Then
                         Posizione_parametro_ = 8
+                    ElseIf Not m.StartsWith("BUTTON") Then
+                        ' A value box of the tool bar: its offset (2), percent (3) or value (4).
+                        Posizione_parametro_ = Array.IndexOf({"correzione_assoluta_valore", "correzione_percentuale_valore", "Valore_input_diretto"}, m) + 2
                     Else
                         Posizione_parametro_ = 1
                     End If

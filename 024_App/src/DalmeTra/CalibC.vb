@@ -30,13 +30,13 @@ Partial Public Class CalibC
     Public Pre_Richiesta_editazione_Valore_o_Caricamento_Array_in_corso As Boolean
 
     ' The value fields of the grid toolbar (ConfiguraBarra puts them on ToolStripVettore).
-    Public correzione_percentuale_valore As New ToolStripTextBox("correzione_percentuale_valore")
+    Public WithEvents correzione_percentuale_valore As New ToolStripTextBox("correzione_percentuale_valore")
     Public correzione_percentuale_valore_etichetta As New ToolStripLabel("%")
     Public correzione_percentuale_valore_separatore As New ToolStripSeparator
-    Public correzione_assoluta_valore As New ToolStripTextBox("correzione_assoluta_valore")
+    Public WithEvents correzione_assoluta_valore As New ToolStripTextBox("correzione_assoluta_valore")
     Public correzione_assoluta_valore_etichetta As New ToolStripLabel("+/-")
     Public correzione_assoluta_valore_separatore As New ToolStripSeparator
-    Public Valore_input_diretto As New ToolStripTextBox("Valore_input_diretto")
+    Public WithEvents Valore_input_diretto As New ToolStripTextBox("Valore_input_diretto")
     Public Valore_input_diretto_separatore As New ToolStripSeparator
     Public BP3D_Label As New ToolStripLabel
     Public BP3D_TEXT As New ToolStripTextBox("BP3D_TEXT")
@@ -186,6 +186,12 @@ Partial Public Class CalibC
     Private Sub Grid_New_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Grid_New.KeyDown
         CalibrationEditor2.CalibrationFormHelper.HandleGridKeyDown(e.KeyCode, myWindowIndex)
         CalibrationEditor2.CalibrationFormHelper.HandleCalibrationKey(myWindowIndex, AppState.CalibrationGlobals.Calibrations(myWindowIndex).indice_oggetto, e.KeyCode, 0)
+    End Sub
+
+    ''' <summary>Enter in a value box of the grid's tool bar applies it to the selected cells: the +/- box
+    ''' adds its value (offset), the % box its percent (gain), the value box sets its value.</summary>
+    Private Sub ValueBox_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles correzione_assoluta_valore.KeyDown, correzione_percentuale_valore.KeyDown, Valore_input_diretto.KeyDown
+        If e.KeyCode = Keys.Enter Then CalibrationEditor2.CalibrationFormHelper.DispatchButtonCommand(myWindowIndex, CType(sender, ToolStripTextBox).Name)
     End Sub
 
     Private Sub MenuStrip2d_ItemClicked(ByVal sender As Object, ByVal e As ToolStripItemClickedEventArgs) Handles MenuStrip2d.ItemClicked
