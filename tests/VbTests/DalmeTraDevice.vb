@@ -6,24 +6,24 @@ Imports Xunit
 Public Module DalmeTraDevice
     ''' <summary>The template's device with one 16-byte calibration table, selected in the window: a K1
     ''' constant at its start, then a 2 x 3 map of bytes (its 3 and 2 breakpoints, then its values), and
-    ''' with checksum a 16-bit XOR checksum in its last two bytes.</summary>
-    Public Sub UseCalibrationDevice(Optional ByVal checksum As Boolean = False)
+    ''' with checksum a 16-bit XOR checksum in its last two bytes; square: a 3 x 3 map in an 18-byte table.</summary>
+    Public Sub UseCalibrationDevice(Optional ByVal checksum As Boolean = False, Optional ByVal square As Boolean = False)
         Dim device As New DataSet
         device.ReadXml(Path.Combine("Templates", "template.XML"))
         device.Tables("CalibrationScalings").Rows(0)("Type") = 1
         AddRow(device, "Groups", "ID=G1", "VarNameL0=Group", "VarNameL1=Group")
         AddRow(device, "CalibrationValues", "FactoryName=K1", "CalibrationTypeID=MAIN", "Address=0x1000", "VarNameL0=K1", "VarNameL1=K1", "DescL0=K1", "DescL1=K1", "Type=1", "NByte=2", "NByteSingleValue=2", "Signed=false",
                "Var_ScalingID=IDENTITY", "Var_Min=0", "Var_Max=65535", "Var_MinEdit=0", "Var_MaxEdit=65535", "Var_Format=0", "GroupID=G1", "Exportable=true", "OffsetByte=0", "OffsetBit=0", "NBit=0", "NBits=0", "SubType=0", "ASAPName=K1")
-        Dim map As New List(Of String) From {"FactoryName=M1", "CalibrationTypeID=MAIN", "Address=0x1002", "VarNameL0=M1", "VarNameL1=M1", "DescL0=M1", "DescL1=M1", "Type=3", "NByte=11", "NByteSingleValue=1", "Signed=false",
-               "EquiSpaced=false", "GroupID=G1", "Exportable=true", "OffsetByte=2", "OffsetBit=0", "ASAPName=M1", "Var_Unit=-", "BreakPoint1_Count=3", "BreakPoint2_Count=2"}
+        Dim map As New List(Of String) From {"FactoryName=M1", "CalibrationTypeID=MAIN", "Address=0x1002", "VarNameL0=M1", "VarNameL1=M1", "DescL0=M1", "DescL1=M1", "Type=3", "NByte=" & If(square, 15, 11), "NByteSingleValue=1", "Signed=false",
+               "EquiSpaced=false", "GroupID=G1", "Exportable=true", "OffsetByte=2", "OffsetBit=0", "ASAPName=M1", "Var_Unit=-", "BreakPoint1_Count=3", "BreakPoint2_Count=" & If(square, 3, 2)}
         For Each axis As String In {"Var_", "BreakPoint1_", "BreakPoint2_"}
             map.AddRange({axis & "Label=" & axis, axis & "ScalingID=IDENTITY", axis & "Format=0", axis & "Unit=-", axis & "Min=0", axis & "Max=255", axis & "MinEdit=0", axis & "MaxEdit=255", axis & "ReferenceChannel="})
         Next
         AddRow(device, "CalibrationMaps", map.Distinct().ToArray())
         If checksum Then AddRow(device, "CalibrationValues", "FactoryName=CHK", "CalibrationTypeID=MAIN", "Address=0x100E", "VarNameL0=CHK", "VarNameL1=CHK", "DescL0=CHK", "DescL1=CHK", "Type=10", "NByte=2", "NByteSingleValue=2", "Signed=false",
                "Var_ScalingID=IDENTITY", "Var_Min=0", "Var_Max=65535", "Var_MinEdit=0", "Var_MaxEdit=65535", "Var_Format=0", "GroupID=G1", "Exportable=true", "OffsetByte=14", "OffsetBit=0", "NBit=0", "NBits=0", "SubType=1", "ASAPName=CHK")
-        AddRow(device, "MemoryMap", "XA_AMMStartAddress=0x1000", "XA_AMMStopAddress=0x100F", "XAV_SizeValue=16", "ID=TAB", "CalibrationType=1", "Counter=0", "ToDeviceVia=0", "Editable=true", "LearnEnable=false", "MaxShutDownTime=0", "FuelLearnValueSize=0", "mSecPauseAfterACK=0", "XA_FlashStartAddress=", "Binary_Format=true", "ReadableByApplication=true",
-               "SRecordStartAddress=0x1000", "SRecordMaxSize=16", "SRecordFill=0xFF", "DescL0=Table", "DescL1=Table")
+        AddRow(device, "MemoryMap", "XA_AMMStartAddress=0x1000", "XA_AMMStopAddress=0x10" & If(square, "11", "0F"), "XAV_SizeValue=" & If(square, 18, 16), "ID=TAB", "CalibrationType=1", "Counter=0", "ToDeviceVia=0", "Editable=true", "LearnEnable=false", "MaxShutDownTime=0", "FuelLearnValueSize=0", "mSecPauseAfterACK=0", "XA_FlashStartAddress=", "Binary_Format=true", "ReadableByApplication=true",
+               "SRecordStartAddress=0x1000", "SRecordMaxSize=" & If(square, 18, 16), "SRecordFill=0xFF", "DescL0=Table", "DescL1=Table")
         AddRow(device, "CalibrationTypes", "ID=MAIN", "Category=1", "Address=0x1000")
         AddRow(device, "Microchip", "MC_LSBMSB=true")
         ' The other kinds of calibration object, none of them in this table.
@@ -34,13 +34,14 @@ Public Module DalmeTraDevice
         Directory.CreateDirectory(Path.Combine("DEVICE", "ENGINE.DEV"))
         device.WriteXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
         ' Devices are read through a cache keyed on the file's time to the second: each kind its own.
-        File.SetLastWriteTime(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), New Date(2026, 1, 1).AddSeconds(If(checksum, 1, 0)))
+        File.SetLastWriteTime(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), New Date(2026, 1, 1).AddSeconds(If(checksum, 1, If(square, 2, 0))))
         CalibrationEditor.ApplicationModule.SharedData.LoadDeviceList(Nothing, Nothing, CalibrationEditor.ApplicationModule.CurrentAlterDevice, "TEST", False, False, False)
-        ' As the window's opening leaves them: type 1 (main calibration), no notes.
+        ' As the window's opening leaves them: type 1 (main calibration), no notes, no table yet.
         For window As Integer = 0 To 1
             With AppState.CalibrationGlobals.Calibrations(window)
                 .Device_selezionato_fullPathDeviceName = .CalibECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(0)
                 .BasicCalibrationInfo.TabelType = 0
+                .BasicCalibrationInfo.num_bytes_tabella = 0
                 .Requested_Calibration_Type_assignment = 1
                 .default_Calibration_Type = 1
                 .Notes = ""

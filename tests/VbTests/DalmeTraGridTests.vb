@@ -130,6 +130,27 @@ Public Class DalmeTraGridTests
     End Sub
 
     <Fact>
+    Public Sub ThreeDChartDrawsTheMapAsASurfaceOverItsBreakpoints()
+        DalmeTraDevice.UseCalibrationDevice(square:=True)
+        window.FindForm().Show()
+        ' The 3 x 3 map: breakpoints 3, 4, 5 and 6, 7, 8, values 9 to 17.
+        File.WriteAllText("SQUARE.TAB", String.Join(vbCrLf, {1, 9, 17}.Select(Function(first) String.Concat(Enumerable.Range(first, If(first = 17, 2, 8)).Select(Function(b) b.ToString().PadLeft(4))))) & vbCrLf)
+        DalmeTraDevice.Opened("SQUARE.TAB")
+        SelectMap(0)
+        Click("BUTTON14")
+        Assert.False(DalmeTraStart.Part(Of SplitContainer)(window, "SplitGridE3d").Panel2Collapsed)
+        Dim surface As Object = window.Chart3d.Charts(0).Series(0)
+        Assert.Equal({3, 3}, {CInt(surface.Data.GridSizeX), CInt(surface.Data.GridSizeZ)})
+        Assert.Equal({3.0, 4.0, 5.0}, Enumerable.Range(0, 3).Select(Function(i) CDbl(surface.XValues(i))))
+        Assert.Equal({6.0, 7.0, 8.0}, Enumerable.Range(0, 3).Select(Function(i) CDbl(surface.ZValues(i))))
+        ' The last row's second value.
+        Assert.Equal(16.0, CDbl(surface.Data.GetDoubleValue(1, 2)))
+        Click("BUTTON14")
+        Assert.True(DalmeTraStart.Part(Of SplitContainer)(window, "SplitGridE3d").Panel2Collapsed)
+        window.FindForm().Hide()
+    End Sub
+
+    <Fact>
     Public Sub RelationsMapShowsTheChosenMap()
         DalmeTraDevice.UseCalibrationDevice()
         OpenMap(0)
