@@ -151,6 +151,33 @@ Public Class DalmeTraGridTests
     End Sub
 
     <Fact>
+    Public Sub BreakpointDeletedAndInsertedOnTheAxis()
+        DalmeTraDevice.UseCalibrationDevice()
+        OpenMap(0)
+        Dim grid As DataGridView = DalmeTraStart.Part(Of DataGridView)(window, "Grid_New")
+        Dim shown = Function() String.Join(";", grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join(",", r.Cells.Cast(Of DataGridViewCell).Skip(1).Where(Function(c) c.OwningColumn.Visible).Select(Function(c) CStr(c.Value)))))
+        ' The breakpoints and values shown. BUTTON07 on the breakpoint 4: its column is hidden.
+        grid.CurrentCell = grid.Rows(0).Cells(2)
+        Click("BUTTON07")
+        Assert.Equal("3,5;8,10;11,13", shown())
+        ' BUTTON05 on the axis asks a new breakpoint, 6 typed: the hidden column takes it, its values extended.
+        Dim answer As New Timer With {.Interval = 100}
+        AddHandler answer.Tick, Sub()
+                                    For Each box As CalneZa.frmCustomInputBox In Application.OpenForms.OfType(Of CalneZa.frmCustomInputBox)().ToList()
+                                        answer.Stop()
+                                        box.Controls.Find("Testo", True)(0).Text = "6"
+                                        CType(box.Controls.Find("_comandi_0", True)(0), Button).PerformClick()
+                                    Next
+                                End Sub
+        answer.Start()
+        grid.CurrentCell = grid.Rows(0).Cells(2)
+        Click("BUTTON05")
+        answer.Stop()
+        Assert.Equal("3,5,6;8,10,10;11,13,13", shown())
+        Click("BUTTON09")
+    End Sub
+
+    <Fact>
     Public Sub RelationsMapShowsTheChosenMap()
         DalmeTraDevice.UseCalibrationDevice()
         OpenMap(0)
