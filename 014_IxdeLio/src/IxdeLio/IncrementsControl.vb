@@ -67,7 +67,7 @@ Public Class IncrementsControl
         DeviceDataSet.Tables(IncrementsTable).Rows.Add(nuovaRiga)
         ' Count - 1 selects the new row as long as the binding source lists rows in table order.
         GetIncrementsControl().IncrementsNavigator.BindingSource.Position = DeviceDataSet.Tables(IncrementsTable).Rows.Count - 1
-        AggiornaItemsDaRules()
+        AggiornaListaIncrementCollegati()
         SetChangedflag(True)
         frmDeviceEditor.MakeSaveButtonsAvailable(False)
         AggiornaStatoPulsanti()
@@ -83,6 +83,8 @@ Public Class IncrementsControl
 
     Private Sub IncrementsControl_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         Me.cerca.ToolTipText = GetLangItem("frmDeviceEditor", "TXT35", Nothing)
+        CollegaNavigatore(IncrementsNavigator, "Increments")
+        PermetteModificare = ModificaAbilitata
     End Sub
 
     Private Sub RICERCATO_Increment_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles RICERCATO_Increment.KeyDown
@@ -213,7 +215,7 @@ Public Class IncrementsControl
             results(0).Item("ID") = nome_Increment
             results(0).EndEdit()
             SetChangedflag(True)
-            AggiornaItemsDaRules()
+            AggiornaListaIncrementCollegati()
         End If
 
         ' Persisted once, after all rows are edited.
@@ -259,7 +261,7 @@ Public Class IncrementsControl
 
             SetChangedflag(True)
             frmDeviceEditor.MakeSaveButtonsAvailable(False)
-            AggiornaItemsDaRules()
+            AggiornaListaIncrementCollegati()
             AggiornaListaIncrementCollegati()
 
             ' Runs last, so Delete and the editors are disabled once the final row is gone.

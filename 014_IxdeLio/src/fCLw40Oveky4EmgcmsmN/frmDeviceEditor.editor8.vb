@@ -1,0 +1,10 @@
+Namespace fCLw40Oveky4EmgcmsmN
+Partial Friend Class frmDeviceEditor
+
+    ''' <summary>The calibration values panel drawn again after its objects changed.</summary>
+    Public Sub DisplaySimpleCalTables()
+        If GetCalibrationValuesControl() IsNot Nothing Then GetCalibrationValuesControl().Refresh()
+    End Sub
+
+End Class
+End Namespace
