@@ -25,7 +25,8 @@ Public Module DalmeTraDevice
         AddRow(device, "MemoryMap", "XA_AMMStartAddress=0x1000", "XA_AMMStopAddress=0x10" & If(square, "11", "0F"), "XAV_SizeValue=" & If(square, 18, 16), "ID=TAB", "CalibrationType=1", "Counter=0", "ToDeviceVia=0", "Editable=true", "LearnEnable=false", "MaxShutDownTime=0", "FuelLearnValueSize=0", "mSecPauseAfterACK=0", "XA_FlashStartAddress=", "Binary_Format=true", "ReadableByApplication=true",
                "SRecordStartAddress=0x1000", "SRecordMaxSize=" & If(square, 18, 16), "SRecordFill=0xFF", "DescL0=Table", "DescL1=Table")
         AddRow(device, "CalibrationTypes", "ID=MAIN", "Category=1", "Address=0x1000")
-        AddRow(device, "Microchip", "MC_LSBMSB=true")
+        ' The microchip LSB first (the template's row, or a new one).
+        If device.Tables.Contains("Microchip") AndAlso device.Tables("Microchip").Rows.Count > 0 Then device.Tables("Microchip").Rows(0)("MC_LSBMSB") = True Else AddRow(device, "Microchip", "MC_LSBMSB=true")
         ' The other kinds of calibration object, none of them in this table.
         For Each kind As String In {"CalibrationLimits", "CalibrationCurves", "CalibrationSharedAxes", "CalibrationCuboids"}
             If Not device.Tables.Contains(kind) Then device.Tables.Add(kind)
