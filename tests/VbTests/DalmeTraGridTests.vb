@@ -70,6 +70,26 @@ Public Class DalmeTraGridTests
     End Sub
 
     <Fact>
+    Public Sub OffsetAndGainTypedInTheToolBarOnTheSelectedCellsAndTheirUndo()
+        DalmeTraDevice.UseCalibrationDevice()
+        OpenMap(0)
+        Dim grid As DataGridView = DalmeTraStart.Part(Of DataGridView)(window, "Grid_New")
+        grid.CurrentCell = grid.Rows(1).Cells(1)
+        grid.Rows(2).Cells(2).Selected = True
+        ' Enter in the +/- box adds its value to the selected cells (offset), in the % box its percent (gain).
+        Dim enter As MethodInfo = GetType(ToolStripTextBox).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance)
+        window.correzione_assoluta_valore.Text = "5"
+        enter.Invoke(window.correzione_assoluta_valore, {New KeyEventArgs(Keys.Enter)})
+        Assert.Equal(New Byte() {13, 9, 10, 11, 17, 13}, Values())
+        window.correzione_percentuale_valore.Text = "50"
+        enter.Invoke(window.correzione_percentuale_valore, {New KeyEventArgs(Keys.Enter)})
+        ' The percent of each cell's value as opened: 13 + 4 and 17 + 6.
+        Assert.Equal(New Byte() {17, 9, 10, 11, 23, 13}, Values())
+        Click("BUTTON09")
+        Assert.Equal(New Byte() {8, 9, 10, 11, 12, 13}, Values())
+    End Sub
+
+    <Fact>
     Public Sub EnterInTheGridSetsTheCellsValueTyped()
         DalmeTraDevice.UseCalibrationDevice()
         OpenMap(0)
@@ -107,6 +127,54 @@ Public Class DalmeTraGridTests
         Click("BUTTON11")
         Assert.True(DalmeTraStart.Part(Of SplitContainer)(window, "SplitGridE2D").Panel2Collapsed)
         window.FindForm().Hide()
+    End Sub
+
+    <Fact>
+    Public Sub ThreeDChartDrawsTheMapAsASurfaceOverItsBreakpoints()
+        DalmeTraDevice.UseCalibrationDevice(square:=True)
+        window.FindForm().Show()
+        ' The 3 x 3 map: breakpoints 3, 4, 5 and 6, 7, 8, values 9 to 17.
+        File.WriteAllText("SQUARE.TAB", String.Join(vbCrLf, {1, 9, 17}.Select(Function(first) String.Concat(Enumerable.Range(first, If(first = 17, 2, 8)).Select(Function(b) b.ToString().PadLeft(4))))) & vbCrLf)
+        DalmeTraDevice.Opened("SQUARE.TAB")
+        SelectMap(0)
+        Click("BUTTON14")
+        Assert.False(DalmeTraStart.Part(Of SplitContainer)(window, "SplitGridE3d").Panel2Collapsed)
+        Dim surface As Object = window.Chart3d.Charts(0).Series(0)
+        Assert.Equal({3, 3}, {CInt(surface.Data.GridSizeX), CInt(surface.Data.GridSizeZ)})
+        Assert.Equal({3.0, 4.0, 5.0}, Enumerable.Range(0, 3).Select(Function(i) CDbl(surface.XValues(i))))
+        Assert.Equal({6.0, 7.0, 8.0}, Enumerable.Range(0, 3).Select(Function(i) CDbl(surface.ZValues(i))))
+        ' The last row's second value.
+        Assert.Equal(16.0, CDbl(surface.Data.GetDoubleValue(1, 2)))
+        Click("BUTTON14")
+        Assert.True(DalmeTraStart.Part(Of SplitContainer)(window, "SplitGridE3d").Panel2Collapsed)
+        window.FindForm().Hide()
+    End Sub
+
+    <Fact>
+    Public Sub BreakpointDeletedAndInsertedOnTheAxis()
+        DalmeTraDevice.UseCalibrationDevice()
+        OpenMap(0)
+        Dim grid As DataGridView = DalmeTraStart.Part(Of DataGridView)(window, "Grid_New")
+        Dim shown = Function() String.Join(";", grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join(",", r.Cells.Cast(Of DataGridViewCell).Skip(1).Where(Function(c) c.OwningColumn.Visible).Select(Function(c) CStr(c.Value)))))
+        ' The breakpoints and values shown. BUTTON07 on the breakpoint 4: its column is hidden.
+        grid.CurrentCell = grid.Rows(0).Cells(2)
+        Click("BUTTON07")
+        Assert.Equal("3,5;8,10;11,13", shown())
+        ' BUTTON05 on the axis asks a new breakpoint, 6 typed: the hidden column takes it, its values extended.
+        Dim answer As New Timer With {.Interval = 100}
+        AddHandler answer.Tick, Sub()
+                                    For Each box As CalneZa.frmCustomInputBox In Application.OpenForms.OfType(Of CalneZa.frmCustomInputBox)().ToList()
+                                        answer.Stop()
+                                        box.Controls.Find("Testo", True)(0).Text = "6"
+                                        CType(box.Controls.Find("_comandi_0", True)(0), Button).PerformClick()
+                                    Next
+                                End Sub
+        answer.Start()
+        grid.CurrentCell = grid.Rows(0).Cells(2)
+        Click("BUTTON05")
+        answer.Stop()
+        Assert.Equal("3,5,6;8,10,10;11,13,13", shown())
+        Click("BUTTON09")
     End Sub
 
     <Fact>
