@@ -15,12 +15,14 @@ Public Class ZenteVexTests
         Me.start = start
         ' What the communication server's installer writes (stubs/setup-registry.sh); the
         ' programmer stops at start without it.
-        Dim server As String = "HKEY_LOCAL_MACHINE\Software\ELVENO Technology Srl\ECUCommServer"
-        If CalneZa.RegistryUtilityModule.GetEcuComServerRegistryValue("Class") = "" Then
-            Microsoft.Win32.Registry.SetValue(server, "Class", "ECUCommServer.Application")
-            Microsoft.Win32.Registry.SetValue(server, "FileName", Path.Combine(BinDir, "ECUCommServer.exe"))
-            Microsoft.Win32.Registry.SetValue(server, "WinName", "ECServer TCP/IP")
-        End If
+        ' Written each time and flushed, as the programmer is a process of its own and another
+        ' program of the run (the ECU stand-in) may have rewritten the key meanwhile.
+        Using server As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\ELVENO Technology Srl\ECUCommServer")
+            server.SetValue("Class", "ECUCommServer.Application")
+            server.SetValue("FileName", Path.Combine(BinDir, "ECUCommServer.exe"))
+            server.SetValue("WinName", "ECServer TCP/IP")
+            server.Flush()
+        End Using
     End Sub
 
     Private Shared ReadOnly Property BinDir As String
