@@ -37,6 +37,11 @@ Public Class MainMenuStart
         CopyShippedData(DataDir)
         Environment.CurrentDirectory = DataDir
         RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", ".")
+        EcuServerRegistry.Write()
+        ' Programs started next read the registry from disk: the value is written out now, not when Mono flushes it later.
+        Using settings As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\ELVENO Technology Srl\ECUCommClient\ECTSettings", True)
+            settings.Flush()
+        End Using
         MainMenuStartup.GeneralSettings = New ECTGPSettings(Environment.SpecialFolder.ApplicationData, "ECTMainMenuTests")
         LanguageHelper.MainMenuData = New DataSet
         LanguageHelper.CommonMenuData = New DataSet

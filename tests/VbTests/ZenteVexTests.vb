@@ -13,16 +13,7 @@ Public Class ZenteVexTests
 
     Public Sub New(ByVal start As MainMenuStart)
         Me.start = start
-        ' What the communication server's installer writes (stubs/setup-registry.sh); the
-        ' programmer stops at start without it.
-        ' Written each time and flushed, as the programmer is a process of its own and another
-        ' program of the run (the ECU stand-in) may have rewritten the key meanwhile.
-        Using server As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\ELVENO Technology Srl\ECUCommServer")
-            server.SetValue("Class", "ECUCommServer.Application")
-            server.SetValue("FileName", Path.Combine(BinDir, "ECUCommServer.exe"))
-            server.SetValue("WinName", "ECServer TCP/IP")
-            server.Flush()
-        End Using
+        EcuServerRegistry.Write()
     End Sub
 
     Private Shared ReadOnly Property BinDir As String
