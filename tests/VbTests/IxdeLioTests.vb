@@ -18,12 +18,7 @@ Public Class IxdeLioData
         MainMenuStart.CopyShippedData(DataDir)
         Process.Start("ln", "-s """ & Path.Combine(Root, "Bin") & """ """ & Path.Combine(DataDir, "Bin") & """").WaitForExit()
         Environment.CurrentDirectory = DataDir
-        RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", ".")
-        EcuServerRegistry.Write()
-        ' Programs started next read the registry from disk: the value is written out now, not when Mono flushes it later.
-        Using settings As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\ELVENO Technology Srl\ECUCommClient\ECTSettings", True)
-            settings.Flush()
-        End Using
+        EcuServerRegistry.WriteDataPath(".")
     End Sub
 
     ''' <summary>Runs Bin/IxdeLio.exe with args in the data folder and returns its exit code.</summary>

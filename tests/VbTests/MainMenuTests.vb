@@ -36,12 +36,7 @@ Public Class MainMenuStart
     Public Sub New()
         CopyShippedData(DataDir)
         Environment.CurrentDirectory = DataDir
-        RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", ".")
-        EcuServerRegistry.Write()
-        ' Programs started next read the registry from disk: the value is written out now, not when Mono flushes it later.
-        Using settings As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\ELVENO Technology Srl\ECUCommClient\ECTSettings", True)
-            settings.Flush()
-        End Using
+        EcuServerRegistry.WriteDataPath(".")
         MainMenuStartup.GeneralSettings = New ECTGPSettings(Environment.SpecialFolder.ApplicationData, "ECTMainMenuTests")
         LanguageHelper.MainMenuData = New DataSet
         LanguageHelper.CommonMenuData = New DataSet
