@@ -26,6 +26,21 @@ Module AppSettings
         Return Path.Combine(folder, "IxdeLio2Settings.xml")
     End Function
 
+    ''' <summary>What the export window (Asap2Export.ExportForm) writes: the ASAP2 description (.A2L) or the HTML page of the device.</summary>
+    Public Enum ExportMode
+        Export
+        Exporthtml
+    End Enum
+
+    ''' <summary>Set once the export window's name checks are built: their grids' edits are checked only then.</summary>
+    Public unk4eMyFUe As Boolean
+    ''' <summary>The name checks look only at the objects marked for the export (Exportable; Open for an HTML page of the open ones only).</summary>
+    Public uMv4qxd9Q9 As Boolean
+    ''' <summary>The HTML page shows only the objects marked Open.</summary>
+    Public Neh4KnMkfI As Boolean
+    ''' <summary>The export window shows the calibrations' validation beside the channels'.</summary>
+    Public ejT4go5Vb7 As Boolean
+
 End Module
 
 ''' <summary>The editor's state as its window's handlers set it: the window open, the ELF being read, the line connected.</summary>

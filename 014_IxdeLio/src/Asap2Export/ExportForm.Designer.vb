@@ -63,12 +63,12 @@ Partial Friend Class ExportForm
         Me.COMMAND_Export = New System.Windows.Forms.Button()
         Me.languagesGroup = New System.Windows.Forms.GroupBox()
         Me.idoptionslayout = New System.Windows.Forms.TableLayoutPanel()
-        Me.Lingue = New CBtBRXPONUWuPoaIwl.SelectorComboBox()
+        Me.Lingue = New Ui.Controls.NoWheelComboBox()
         Me.Languagelabel = New System.Windows.Forms.Label()
         Me.replaceDisplayIdentifierWithAsap3Name = New System.Windows.Forms.CheckBox()
         Me.replaceNameWithAsap3Name = New System.Windows.Forms.CheckBox()
         Me.DescriptorGroups = New System.Windows.Forms.GroupBox()
-        Me.Descrittori = New CBtBRXPONUWuPoaIwl.SelectorComboBox()
+        Me.Descrittori = New Ui.Controls.NoWheelComboBox()
         Me.StartupTimer = New System.Windows.Forms.Timer(Me.components)
         Me.CloseTimer = New System.Windows.Forms.Timer(Me.components)
         Me.ASAP2_Main_Layout.SuspendLayout()
@@ -727,8 +727,8 @@ Partial Friend Class ExportForm
     Friend WithEvents COMMAND_save As System.Windows.Forms.Button
     Friend WithEvents languagesGroup As System.Windows.Forms.GroupBox
     Friend WithEvents DescriptorGroups As System.Windows.Forms.GroupBox
-    Friend WithEvents Lingue As CBtBRXPONUWuPoaIwl.SelectorComboBox
-    Friend WithEvents Descrittori As CBtBRXPONUWuPoaIwl.SelectorComboBox
+    Friend WithEvents Lingue As Ui.Controls.NoWheelComboBox
+    Friend WithEvents Descrittori As Ui.Controls.NoWheelComboBox
     Friend WithEvents CHECK_TEXTRECORDS As System.Windows.Forms.Label
     Friend WithEvents textrecords As System.Windows.Forms.PictureBox
     Friend WithEvents NF_Page6 As System.Windows.Forms.TabPage

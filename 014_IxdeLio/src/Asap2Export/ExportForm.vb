@@ -23,7 +23,7 @@ Partial Friend Class ExportForm
     Private useAsap3DisplayId As Boolean
     Private useAsap3Name As Boolean
     Private hasAsapNameColumn As Boolean
-    Private activeMode As SettingsHolder.AppSettings.ExportMode
+    Private activeMode As AppSettings.ExportMode
     Private isLoading As Boolean
     Private languageIndex As Integer
     ''' <summary>
@@ -49,7 +49,7 @@ Partial Friend Class ExportForm
     Private cuboidsChecker As CheckNameFormat
     Private sharedAxesChecker As CheckNameFormat
 
-    Public Sub New(ByVal mode As SettingsHolder.AppSettings.ExportMode)
+    Public Sub New(ByVal mode As AppSettings.ExportMode)
 
         MyBase.New()
         InitializeComponent()
@@ -63,7 +63,7 @@ Partial Friend Class ExportForm
 
         ' This flag is False while the form is being built and set True at the end of load.
         ' RebuildCheckers and tab changes set it False around their work.
-        SettingsHolder.AppSettings.unk4eMyFUe = False
+        AppSettings.unk4eMyFUe = False
     End Sub
 
     '' risposta alla modifica della selezione della lingua --------------------------------------------
@@ -100,7 +100,7 @@ Partial Friend Class ExportForm
     Public Sub UpdateExportButtons()
         ' Or evaluates both calls. Export is possible only with no unsaved changes, so name edits
         ' must be saved first.
-        Dim hasChanges As Boolean = DeviceApi.CalibrationTools.DeaV6ZE6Ef() Or RuntimeContext.ActiveDevice.dDD8P0C9Cv.HasChanges()
+        Dim hasChanges As Boolean = HasPendingModifications() Or DeviceDataSet.HasChanges()
         ' The four flags are refreshed by their own validators, and any of them can disable
         ' Export.
         COMMAND_Export.Enabled = settingsFileValid And outputNameValid And validationPassed And namesFormatValid And Not hasChanges
@@ -113,12 +113,12 @@ Partial Friend Class ExportForm
     End Sub
     Public Sub ValidateSettingsFile()
         Select Case activeMode
-            Case SettingsHolder.AppSettings.ExportMode.Export
+            Case AppSettings.ExportMode.Export
                 ' In A2L mode an empty or blank settings path is accepted. HTML mode needs an
                 ' existing stylesheet. File.Exists returns False for empty or malformed paths
                 ' instead of throwing.
                 settingsFileValid = IO.File.Exists(LABEL_SETTINGSFILE_NAME.Text) Or LABEL_SETTINGSFILE_NAME.Text.Trim = ""
-            Case SettingsHolder.AppSettings.ExportMode.Exporthtml
+            Case AppSettings.ExportMode.Exporthtml
                 settingsFileValid = IO.File.Exists(LABEL_SETTINGSFILE_NAME.Text)
         End Select
         If settingsFileValid Then
@@ -154,8 +154,8 @@ Partial Friend Class ExportForm
         Dim exporthtmldir As String = ""
 
         Select Case activeMode
-            Case SettingsHolder.AppSettings.ExportMode.Exporthtml 'modalita XLST
-                Dim XSLTFileName As String = SharedData.Carica_Settaggi(RemoteManager, CurrentUserName, "HTML", "XSLTFileName", False)
+            Case AppSettings.ExportMode.Exporthtml 'modalita XLST
+                Dim XSLTFileName As String = SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "HTML", "XSLTFileName", False)
                 If XSLTFileName = "" Then XSLTFileName = EvneZa.Directory_Base_ECT() & "\TEMPLATES\device.XSLT"
                 Try
                     ' GetDirectoryName throws on malformed paths. The dialog then opens with no
@@ -167,7 +167,7 @@ Partial Friend Class ExportForm
                 Do
                     ' Replace(".XSLT", ".", "") yields "XSLT", the extension filter. The loop
                     ' repeats until a non-empty file is chosen or the dialog is cancelled.
-                    If Not DialogModule.ApriFile(MainForm, SelectedFiles, MessageService.WoayoExro0("OPEN_XSLT_TITLE", "STANDARD_OPEN"), "", Replace(".XSLT", ".", ""), exporthtmldir, "", False) Then
+                    If Not DialogModule.ApriFile(frmDeviceEditor, SelectedFiles, Determina_titolo_filedialog(SharedVars, "OPEN_XSLT_TITLE", "STANDARD_OPEN"), "", Replace(".XSLT", ".", ""), exporthtmldir, "", False) Then
                         Exit Sub
                     End If
                     If UCase(SelectedFiles(0)) <> "" Then
@@ -175,9 +175,9 @@ Partial Friend Class ExportForm
                         Exit Do
                     End If
                 Loop
-            Case SettingsHolder.AppSettings.ExportMode.Export 'modalita INI
-                exporthtmldir = FileModule.GetPath(SharedData.GetDevice_PathAndCompleteName(RuntimeContext.ActiveDevice.bDd8apkoMJ))
-                exporthtmldir = SharedData.Carica_Settaggi(RemoteManager, CurrentUserName, "ASAP2", "INIDirectory", False)
+            Case AppSettings.ExportMode.Export 'modalita INI
+                exporthtmldir = FileModule.GetPath(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice))
+                exporthtmldir = SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "ASAP2", "INIDirectory", False)
                 ' A path already in the box takes precedence over the saved INIDirectory, and its
                 ' file is preselected.
                 If FileModule.GetPath(LABEL_SETTINGSFILE_NAME.Text) <> "" Then
@@ -187,7 +187,7 @@ Partial Friend Class ExportForm
 
                 Do
                     ' Strings.Right(".INI", 3) yields "INI".
-                    If Not DialogModule.ApriFile(MainForm, SelectedFiles, MessageService.WoayoExro0("OPEN_INI_TITLE", "STANDARD_OPEN"), "", Strings.Right(".INI", 3), exporthtmldir, "", False) Then
+                    If Not DialogModule.ApriFile(frmDeviceEditor, SelectedFiles, Determina_titolo_filedialog(SharedVars, "OPEN_INI_TITLE", "STANDARD_OPEN"), "", Strings.Right(".INI", 3), exporthtmldir, "", False) Then
                         Exit Sub
                     End If
                     If UCase(SelectedFiles(0)) <> "" Then
@@ -195,7 +195,7 @@ Partial Friend Class ExportForm
 
                         Dim exportInidir As String = FileModule.GetPath(SelectedFiles(0))
                         ' salvataggio session variables
-                        SharedData.Salva_Settaggi(RemoteManager, CurrentUserName, "ASAP2", "INIDirectory", exportInidir, False, False)
+                        SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "ASAP2", "INIDirectory", exportInidir, False, False)
                         Exit Do
                     End If
                 Loop
@@ -209,23 +209,23 @@ Partial Friend Class ExportForm
         Dim stringa As String = ""
         Dim exporthtmldir As String = ""
         Select Case activeMode
-            Case SettingsHolder.AppSettings.ExportMode.Export
-                exporthtmldir = SharedData.Carica_Settaggi(RemoteManager, CurrentUserName, "ASAP2", "OUTDirectory", False)
-                If exporthtmldir = "" Then exporthtmldir = FileModule.GetPath(SharedData.GetDevice_PathAndCompleteName(RuntimeContext.ActiveDevice.bDd8apkoMJ))
+            Case AppSettings.ExportMode.Export
+                exporthtmldir = SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "ASAP2", "OUTDirectory", False)
+                If exporthtmldir = "" Then exporthtmldir = FileModule.GetPath(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice))
                 If LABEL_OUTPPUTNAME.Text <> "" Then
                     stringa = LABEL_OUTPPUTNAME.Text
                 Else
-                    stringa = Replace(SharedData.GetDevice_PathAndCompleteName(RuntimeContext.ActiveDevice.bDd8apkoMJ), ".XML", ".a2l")
+                    stringa = Replace(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice), ".XML", ".a2l")
                     ' With an ELFData table, the suggested name is the ELFNAme of its first row
                     ' plus ".a2l" in the chosen directory. The table must then hold at least one
                     ' row.
-                    If RuntimeContext.ActiveDevice.dDD8P0C9Cv.Tables.Contains("ELFData") Then stringa = exporthtmldir & "\" & CStr(RuntimeContext.ActiveDevice.dDD8P0C9Cv.Tables("ELFData").Rows(0)("ELFNAme")) & ".a2l"
+                    If DeviceDataSet.Tables.Contains("ELFData") Then stringa = exporthtmldir & "\" & CStr(DeviceDataSet.Tables("ELFData").Rows(0)("ELFNAme")) & ".a2l"
                 End If
                 ' The directory of the current output text takes precedence over the saved
                 ' OUTDirectory.
                 If FileModule.GetPath(LABEL_OUTPPUTNAME.Text) <> "" Then exporthtmldir = FileModule.GetPath(LABEL_OUTPPUTNAME.Text)
                 Do
-                    If Not DialogModule.SalvaFile(MainForm, SelectedFile, MessageService.WoayoExro0("SAVE_A2L_TITLE", "STANDARD_SAVE"), stringa, Strings.Right(".a2l", 3), "", exporthtmldir, False) Then
+                    If Not DialogModule.SalvaFile(frmDeviceEditor, SelectedFile, Determina_titolo_filedialog(SharedVars, "SAVE_A2L_TITLE", "STANDARD_SAVE"), stringa, Strings.Right(".a2l", 3), "", exporthtmldir, False) Then
                         Exit Sub
                     End If
                     If UCase(SelectedFile) <> "" Then
@@ -233,21 +233,21 @@ Partial Friend Class ExportForm
                         exporthtmldir = FileModule.GetPath(LABEL_OUTPPUTNAME.Text)
                         ' The A2L output directory is saved as soon as it is picked. The HTML
                         ' directory is saved when the form closes.
-                        SharedData.Salva_Settaggi(RemoteManager, CurrentUserName, "ASAP2", "OUTDirectory", exporthtmldir, False, False)
+                        SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "ASAP2", "OUTDirectory", exporthtmldir, False, False)
                         Exit Do
                     End If
                 Loop
-            Case SettingsHolder.AppSettings.ExportMode.Exporthtml
-                exporthtmldir = SharedData.Carica_Settaggi(RemoteManager, CurrentUserName, "HTML", "HTMLDirectory", False)
-                If exporthtmldir = "" Then exporthtmldir = FileModule.GetPath(SharedData.GetDevice_PathAndCompleteName(RuntimeContext.ActiveDevice.bDd8apkoMJ))
+            Case AppSettings.ExportMode.Exporthtml
+                exporthtmldir = SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "HTML", "HTMLDirectory", False)
+                If exporthtmldir = "" Then exporthtmldir = FileModule.GetPath(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice))
                 If LABEL_OUTPPUTNAME.Text <> "" Then
                     stringa = LABEL_OUTPPUTNAME.Text
                 Else
-                    stringa = Replace(SharedData.GetDevice_PathAndCompleteName(RuntimeContext.ActiveDevice.bDd8apkoMJ), ".XML", ".HTML")
+                    stringa = Replace(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice), ".XML", ".HTML")
                 End If
                 If FileModule.GetPath(LABEL_OUTPPUTNAME.Text) <> "" Then exporthtmldir = FileModule.GetPath(LABEL_OUTPPUTNAME.Text)
                 Do
-                    If Not DialogModule.SalvaFile(MainForm, SelectedFile, MessageService.WoayoExro0("SAVE_HTML_TITLE", "STANDARD_SAVE"), stringa, Replace(".HTML", ".", ""), "", exporthtmldir, False) Then
+                    If Not DialogModule.SalvaFile(frmDeviceEditor, SelectedFile, Determina_titolo_filedialog(SharedVars, "SAVE_HTML_TITLE", "STANDARD_SAVE"), stringa, Replace(".HTML", ".", ""), "", exporthtmldir, False) Then
                         Exit Sub
                     End If
                     If UCase(SelectedFile) <> "" Then
@@ -271,21 +271,21 @@ Partial Friend Class ExportForm
     ''' insieme di memorizzazione dei settaggi della form per la modalità EXPORT del device a2l e html
     Private Sub QuittExport(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Select Case activeMode
-            Case SettingsHolder.AppSettings.ExportMode.Export
-                SharedData.SetDtbLasta2lIniFileName(RemoteManager, RuntimeContext.ActiveDevice.bDd8apkoMJ, LABEL_SETTINGSFILE_NAME.Text)
-                SharedData.SetDtbLasta2lOutputFileName(RemoteManager, RuntimeContext.ActiveDevice.bDd8apkoMJ, LABEL_OUTPPUTNAME.Text)
-            Case SettingsHolder.AppSettings.ExportMode.Exporthtml
+            Case AppSettings.ExportMode.Export
+                SharedVars.ECTDevicesXMLClassObj.SetDtbLasta2lIniFileName(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice, LABEL_SETTINGSFILE_NAME.Text)
+                SharedVars.ECTDevicesXMLClassObj.SetDtbLasta2lOutputFileName(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice, LABEL_OUTPPUTNAME.Text)
+            Case AppSettings.ExportMode.Exporthtml
                 Dim XSLTFileName As String = LABEL_SETTINGSFILE_NAME.Text
                 ' salvataggio session variables
-                SharedData.Salva_Settaggi(RemoteManager, CurrentUserName, "HTML", "XSLTFileName", XSLTFileName, False, False)
+                SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "HTML", "XSLTFileName", XSLTFileName, False, False)
                 Dim OutDir As String = FileModule.GetPath(LABEL_OUTPPUTNAME.Text)
                 ' salvataggio session variables
-                SharedData.Salva_Settaggi(RemoteManager, CurrentUserName, "HTML", "HTMLDirectory", OutDir, False, False)
+                SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "HTML", "HTMLDirectory", OutDir, False, False)
         End Select
 
         ' Every default view of the active device's tables is left without a row filter, so all
         ' rows are visible after this form.
-        For Each dtb As System.Data.DataTable In RuntimeContext.ActiveDevice.dDD8P0C9Cv.Tables
+        For Each dtb As System.Data.DataTable In DeviceDataSet.Tables
             dtb.DefaultView.RowFilter = ""
         Next
 
@@ -329,19 +329,19 @@ Partial Friend Class ExportForm
         Dim menuText As String
         Dim readFlag1 As Boolean
         Dim readFlag2 As Boolean
-        ParallelCommSetup.FormLocalizer.nBpNcsf1GS(Me, Me.Name)
+        Traduzione_Form_e_Settaggio_Proprietà_Generali_Form(Me, Me.Name)
         Dim menuArgs() As String = {}
         Select Case activeMode
-            Case SettingsHolder.AppSettings.ExportMode.Export
+            Case AppSettings.ExportMode.Export
                 Me.Icon = My.Resources.asam
                 menuArgs = {"ASAP2"}
-                menuText = GetMenuText("frmExport", "WINNAME", menuArgs)
+                menuText = GetLangItem("frmExport", "WINNAME", menuArgs)
                 Me.Text = menuText
                 menuArgs = {".a2l"}
-                menuText = GetMenuText("frmExport", "COMMAND_Export", menuArgs)
+                menuText = GetLangItem("frmExport", "COMMAND_Export", menuArgs)
                 COMMAND_Export.Text = menuText
                 menuArgs = {"INI"}
-                menuText = GetMenuText("frmExport", "LABEL_SETTINGSFILE", menuArgs)
+                menuText = GetLangItem("frmExport", "LABEL_SETTINGSFILE", menuArgs)
                 Me.SETTINGSFILEGB.Text = menuText
                 Me.html_optionsLayout.Visible = False
                 Me.A2_optionsLayout.Dock = DockStyle.Fill
@@ -349,25 +349,25 @@ Partial Friend Class ExportForm
 
                 ' uMv4qxd9Q9 is always True in A2L mode. In HTML mode it mirrors Neh4KnMkfI, the
                 ' same rule as in HtmlOpenOnlyChanged.
-                SettingsHolder.AppSettings.uMv4qxd9Q9 = True
+                AppSettings.uMv4qxd9Q9 = True
 
-            Case SettingsHolder.AppSettings.ExportMode.Exporthtml
+            Case AppSettings.ExportMode.Exporthtml
                 Me.Icon = My.Resources.htmlico
                 menuArgs = {"HTML"}
-                menuText = GetMenuText("frmExport", "WINNAME", menuArgs)
+                menuText = GetLangItem("frmExport", "WINNAME", menuArgs)
                 Me.Text = menuText
                 menuArgs = {".html"}
-                menuText = GetMenuText("frmExport", "COMMAND_Export", menuArgs)
+                menuText = GetLangItem("frmExport", "COMMAND_Export", menuArgs)
                 COMMAND_Export.Text = menuText
                 menuArgs = {"XSLT"}
-                menuText = GetMenuText("frmExport", "LABEL_SETTINGSFILE", menuArgs)
+                menuText = GetLangItem("frmExport", "LABEL_SETTINGSFILE", menuArgs)
                 Me.SETTINGSFILEGB.Text = menuText
                 Me.A2_optionsLayout.Visible = False
                 Me.html_optionsLayout.Dock = DockStyle.Fill
                 Me.html_optionsLayout.Visible = True
-                Me.CHECK_HTML_OPEN_ONLY.Checked = SettingsHolder.AppSettings.Neh4KnMkfI
+                Me.CHECK_HTML_OPEN_ONLY.Checked = AppSettings.Neh4KnMkfI
 
-                SettingsHolder.AppSettings.uMv4qxd9Q9 = SettingsHolder.AppSettings.Neh4KnMkfI
+                AppSettings.uMv4qxd9Q9 = AppSettings.Neh4KnMkfI
 
         End Select
         ' Filling the combos and setting the check boxes raise their change handlers. While
@@ -381,7 +381,7 @@ Partial Friend Class ExportForm
         hasAsapNameColumn = False
         ' The device file is read separately to see if Channels has an ASAPName column. Only the
         ' display-identifier option is hidden when it does not.
-        If SharedData.MyReadXML_general(RemoteManager, CssDt, SharedData.GetDevice_PathAndCompleteName(RuntimeContext.ActiveDevice.bDd8apkoMJ), readFlag1, readFlag2) Then
+        If SharedVars.ECTDevicesXMLClassObj.MyReadXML_general(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, CssDt, SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice), readFlag1, readFlag2) Then
             If CssDt.Tables.Contains("Channels") Then
                 If CssDt.Tables("Channels").Columns.Contains("ASAPName") Then
                     hasAsapNameColumn = True
@@ -391,7 +391,7 @@ Partial Friend Class ExportForm
         replaceDisplayIdentifierWithAsap3Name.Visible = hasAsapNameColumn
 
         Dim appo As String = ""
-        appo = SharedData.Carica_Settaggi(RemoteManager, CurrentUserName, "ASAP2", "ReplaceDisplayIdentifierWithASAP3Name", False)
+        appo = SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "ASAP2", "ReplaceDisplayIdentifierWithASAP3Name", False)
         ' Only "1", after Trim, means on. A missing or empty setting means off.
         If appo.Trim = "1" Then
             useAsap3DisplayId = True
@@ -399,7 +399,7 @@ Partial Friend Class ExportForm
             useAsap3DisplayId = False
         End If
         replaceDisplayIdentifierWithAsap3Name.Checked = useAsap3DisplayId
-        appo = SharedData.Carica_Settaggi(RemoteManager, CurrentUserName, "ASAP2", "ReplaceNameWithASAP3Name", False)
+        appo = SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "ASAP2", "ReplaceNameWithASAP3Name", False)
         If appo.Trim = "1" Then
             useAsap3Name = True
         Else
@@ -410,25 +410,25 @@ Partial Friend Class ExportForm
 
         isLoading = False
         Select Case activeMode
-            Case SettingsHolder.AppSettings.ExportMode.Export
-                LABEL_SETTINGSFILE_NAME.Text = SharedData.GetDtbLasta2lIniFileName(RuntimeContext.ActiveDevice.bDd8apkoMJ)
+            Case AppSettings.ExportMode.Export
+                LABEL_SETTINGSFILE_NAME.Text = SharedVars.ECTDevicesXMLClassObj.GetDtbLasta2lIniFileName(extern_shared_IndiceDevice)
                 ' Validation is called explicitly because TextChanged does not fire when the
                 ' loaded text equals the current text.
                 ValidateSettingsFile()
-                LABEL_OUTPPUTNAME.Text = SharedData.GetDtbLasta2lOutputFileName(RuntimeContext.ActiveDevice.bDd8apkoMJ)
+                LABEL_OUTPPUTNAME.Text = SharedVars.ECTDevicesXMLClassObj.GetDtbLasta2lOutputFileName(extern_shared_IndiceDevice)
                 ValidateOutputName()
 
-            Case SettingsHolder.AppSettings.ExportMode.Exporthtml
-                Dim XSLTFileName As String = SharedData.Carica_Settaggi(RemoteManager, CurrentUserName, "HTML", "XSLTFileName", False)
+            Case AppSettings.ExportMode.Exporthtml
+                Dim XSLTFileName As String = SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "HTML", "XSLTFileName", False)
                 If XSLTFileName = "" Then XSLTFileName = EvneZa.Directory_Base_ECT() & "\TEMPLATES\device.XSLT"
                 LABEL_SETTINGSFILE_NAME.Text = XSLTFileName
                 ValidateSettingsFile()
-                Dim OutDir As String = SharedData.Carica_Settaggi(RemoteManager, CurrentUserName, "HTML", "HTMLDirectory", False)
-                If OutDir = "" Then OutDir = IO.Path.GetDirectoryName(SharedData.GetDevice_PathAndCompleteName(RuntimeContext.ActiveDevice.bDd8apkoMJ))
+                Dim OutDir As String = SharedVars.ECTDevicesXMLClassObj.Carica_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "HTML", "HTMLDirectory", False)
+                If OutDir = "" Then OutDir = IO.Path.GetDirectoryName(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice))
                 ' The directory may lack a trailing separator. Example: directory "dev" and device
                 ' "motor.xml" give "dev\motor.HTML".
                 If Not OutDir.EndsWith("\") Then OutDir = OutDir & "\"
-                LABEL_OUTPPUTNAME.Text = OutDir & IO.Path.GetFileNameWithoutExtension(SharedData.GetDevice_PathAndCompleteName(RuntimeContext.ActiveDevice.bDd8apkoMJ)) & ".HTML"
+                LABEL_OUTPPUTNAME.Text = OutDir & IO.Path.GetFileNameWithoutExtension(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice)) & ".HTML"
                 ValidateOutputName()
 
         End Select
@@ -440,35 +440,35 @@ Partial Friend Class ExportForm
         tabImages.Images.Add(My.Resources.Wrong)
         tabImages.Images.Add(My.Resources.Good)
         TABS_namesformat.ImageList = tabImages
-        NF_Page1.Text = GetMenuText("frmDeviceEditor", "TAB_CHANNELS", Nothing)
-        NF_Page2.Text = GetMenuText("frmDeviceEditor", "TAB_VALUES", Nothing)
-        NF_Page3.Text = GetMenuText("frmDeviceEditor", "TAB_CURVES", Nothing)
-        NF_Page4.Text = GetMenuText("frmDeviceEditor", "TAB_MAPS", Nothing)
-        NF_Page5.Text = GetMenuText("frmDeviceEditor", "TAB_CUBOIDS", Nothing)
-        NF_Page6.Text = GetMenuText("frmDeviceEditor", "TAB_SHAREDAXES", Nothing)
+        NF_Page1.Text = GetLangItem("frmDeviceEditor", "TAB_CHANNELS", Nothing)
+        NF_Page2.Text = GetLangItem("frmDeviceEditor", "TAB_VALUES", Nothing)
+        NF_Page3.Text = GetLangItem("frmDeviceEditor", "TAB_CURVES", Nothing)
+        NF_Page4.Text = GetLangItem("frmDeviceEditor", "TAB_MAPS", Nothing)
+        NF_Page5.Text = GetLangItem("frmDeviceEditor", "TAB_CUBOIDS", Nothing)
+        NF_Page6.Text = GetLangItem("frmDeviceEditor", "TAB_SHAREDAXES", Nothing)
 
-        validationGB.Visible = ServerNodes(0).ECTCommObj.DevIDVAR(RuntimeContext.ActiveDevice.NOl85yVJ84).ElfOriented
+        validationGB.Visible = Using_ELF_For_Validation
         If AllowEdit Then
             channelvalimage.Image = My.Resources.Good
         Else
             channelvalimage.Image = My.Resources.Wrong
         End If
-        If IsEcuConnected Then
+        If Connected Then
             calibvalimage.Image = My.Resources.Good
         Else
             calibvalimage.Image = My.Resources.Wrong
         End If
         ' A device that is not ELF-oriented never blocks Export through this flag.
-        validationPassed = ShowErrors Or (Not ServerNodes(0).ECTCommObj.DevIDVAR(RuntimeContext.ActiveDevice.NOl85yVJ84).ElfOriented)
+        validationPassed = ShowErrors Or (Not Using_ELF_For_Validation)
         ' The second row is the first row's height times 0 or 1. With 24 the group is 24 + 24 + 20
         ' = 68 high, or 24 + 0 + 20 = 44 with the row hidden.
-        ValidationLayout.RowStyles(1).Height = ValidationLayout.RowStyles(0).Height * MathModule.BoolToInt01(SettingsHolder.AppSettings.ejT4go5Vb7)
+        ValidationLayout.RowStyles(1).Height = ValidationLayout.RowStyles(0).Height * MathModule.BoolToInt01(AppSettings.ejT4go5Vb7)
         validationGB.Height = CInt(ValidationLayout.RowStyles(0).Height + ValidationLayout.RowStyles(1).Height + 20)
 
         '' verifica Format dei data-grid
         RebuildCheckers()
 
-        SettingsHolder.AppSettings.unk4eMyFUe = True
+        AppSettings.unk4eMyFUe = True
         loadCompleted = True
         ' The form stays disabled until StartupTimer sees at least 1000 ms elapsed with the form
         ' visible.
@@ -485,16 +485,16 @@ Partial Friend Class ExportForm
         Me.selectedDescriptors = New Collections.Generic.List(Of String)
 
         Select Case activeMode
-            Case SettingsHolder.AppSettings.ExportMode.Exporthtml
+            Case AppSettings.ExportMode.Exporthtml
                 ' In HTML mode the "all" entry takes index 0, so descriptor IDs start at index 1.
                 ' In A2L mode index 0 is the first ID.
-                Descrittori.Items.Add(GetMenuText("frmExport", "ALL_DESCRIPTORS", Nothing))
+                Descrittori.Items.Add(GetLangItem("frmExport", "ALL_DESCRIPTORS", Nothing))
         End Select
 
-        If RuntimeContext.ActiveDevice.dDD8P0C9Cv.Tables.Contains("CalibrationTypes") Then
-            If RuntimeContext.ActiveDevice.dDD8P0C9Cv.Tables("CalibrationTypes").Rows.Count > 0 Then
-                For i As Integer = 0 To RuntimeContext.ActiveDevice.dDD8P0C9Cv.Tables("CalibrationTypes").Rows.Count - 1
-                    Descrittori.Items.Add(CStr(RuntimeContext.ActiveDevice.dDD8P0C9Cv.Tables("CalibrationTypes").Rows(i).Item("ID")))
+        If DeviceDataSet.Tables.Contains("CalibrationTypes") Then
+            If DeviceDataSet.Tables("CalibrationTypes").Rows.Count > 0 Then
+                For i As Integer = 0 To DeviceDataSet.Tables("CalibrationTypes").Rows.Count - 1
+                    Descrittori.Items.Add(CStr(DeviceDataSet.Tables("CalibrationTypes").Rows(i).Item("ID")))
                 Next
             End If
         End If
@@ -513,15 +513,15 @@ Partial Friend Class ExportForm
     End Sub
     Public Sub LoadLanguages()
         Lingue.Items.Clear()
-        For i As Integer = 0 To UBound(MenuLanguageNames)
-            ' Empty slots in MenuLanguageNames are not added to the combo.
-            If Not MenuLanguageNames(i) Is Nothing Then Lingue.Items.Add(MenuLanguageNames(i))
+        For i As Integer = 0 To UBound(SharedVars.LanguageNames)
+            ' Empty slots in SharedVars.LanguageNames are not added to the combo.
+            If Not SharedVars.LanguageNames(i) Is Nothing Then Lingue.Items.Add(SharedVars.LanguageNames(i))
         Next
 
         ' The stored index must lie within the combo's item count, or setting SelectedIndex
         ' throws.
-        Lingue.SelectedIndex = SettingsHolder.AppSettings.a1q46DULM6
-        languageIndex = SettingsHolder.AppSettings.a1q46DULM6
+        Lingue.SelectedIndex = SharedVars.extern_Selected_Language
+        languageIndex = SharedVars.extern_Selected_Language
 
     End Sub
     Public Sub RefreshValidationStatus()
@@ -575,7 +575,7 @@ Partial Friend Class ExportForm
             End If
             ' Without this table the sixth page has been removed, and TabPages(5) would be out of
             ' range.
-            If RuntimeContext.ActiveDevice.dDD8P0C9Cv.Tables.Contains("CalibrationSharedAxes") Then
+            If DeviceDataSet.Tables.Contains("CalibrationSharedAxes") Then
                 If sharedAxisErrors > 0 Then
                     TABS_namesformat.TabPages(5).ImageIndex = 1
                 Else
@@ -596,9 +596,9 @@ Partial Friend Class ExportForm
             ' never filtered by descriptor.
             Dim appo1 As String = " AND (CalibrationTypeID='" & filtercalibrazionetype & "')"
             Select Case activeMode
-                Case SettingsHolder.AppSettings.ExportMode.Export
+                Case AppSettings.ExportMode.Export
                     filterttypeappo = "Exportable"
-                Case SettingsHolder.AppSettings.ExportMode.Exporthtml
+                Case AppSettings.ExportMode.Exporthtml
                     filterttypeappo = "Open"
                     ' Index 0 in HTML mode is "all descriptors", so no descriptor condition is
                     ' added.
@@ -611,9 +611,9 @@ Partial Friend Class ExportForm
             channelfilter = "(Type = 1024) AND (" & filterttypeappo & " = true)"
             valuesfilter = "(Type = 50) AND (" & filterttypeappo & " = true)" & appo1
             Dim valuestype6filter As String = "(Type = 6) AND (" & filterttypeappo & " = true)" & appo1
-            Dim dsdetails1 As System.Data.DataRow() = RuntimeContext.ActiveDevice.dDD8P0C9Cv.Tables("Channels").Select(channelfilter)
-            Dim dsdetails2 As System.Data.DataRow() = RuntimeContext.ActiveDevice.dDD8P0C9Cv.Tables("CalibrationValues").Select(valuesfilter)
-            Dim dsdetails3 As System.Data.DataRow() = RuntimeContext.ActiveDevice.dDD8P0C9Cv.Tables("CalibrationValues").Select(valuestype6filter)
+            Dim dsdetails1 As System.Data.DataRow() = DeviceDataSet.Tables("Channels").Select(channelfilter)
+            Dim dsdetails2 As System.Data.DataRow() = DeviceDataSet.Tables("CalibrationValues").Select(valuesfilter)
+            Dim dsdetails3 As System.Data.DataRow() = DeviceDataSet.Tables("CalibrationValues").Select(valuestype6filter)
 
             ' Any matching row in the three selections sets the Maybe image. Otherwise the image
             ' is Good.
@@ -646,9 +646,9 @@ Partial Friend Class ExportForm
     End Sub
     Private Sub TabIndexChange(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TABS_namesformat.SelectedIndexChanged
         ' The flag is False while a tab's checker is switched in, as in RebuildCheckers.
-        SettingsHolder.AppSettings.unk4eMyFUe = False
+        AppSettings.unk4eMyFUe = False
         TabPageChange(CType(sender, TabControl).SelectedIndex)
-        SettingsHolder.AppSettings.unk4eMyFUe = True
+        AppSettings.unk4eMyFUe = True
     End Sub
     Private Sub TabPageChange(ByVal X As Integer)
         Select Case X
@@ -697,10 +697,10 @@ Partial Friend Class ExportForm
     Private Sub ExportClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles COMMAND_Export.Click
         Dim exportResult As Integer
         Select Case activeMode
-            Case SettingsHolder.AppSettings.ExportMode.Export
-                RuntimeContext.ActiveDevice.Pb08S3n3bP(SharedData.GetDevice_PathAndCompleteName(RuntimeContext.ActiveDevice.bDd8apkoMJ), languageIndex, useAsap3DisplayId, useAsap3Name, LABEL_SETTINGSFILE_NAME.Text, LABEL_OUTPPUTNAME.Text, selectedDescriptors, CHECK_A2_LogFile.Checked, exportResult)
+            Case AppSettings.ExportMode.Export
+                lib_a2lgen_DN.ModuloA2l.ExportA2L(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice), languageIndex, useAsap3DisplayId, useAsap3Name, LABEL_SETTINGSFILE_NAME.Text, LABEL_OUTPPUTNAME.Text, selectedDescriptors, CHECK_A2_LogFile.Checked, exportResult)
 
-            Case SettingsHolder.AppSettings.ExportMode.Exporthtml
+            Case AppSettings.ExportMode.Exporthtml
                 ExportHtml()
         End Select
     End Sub
@@ -712,20 +712,20 @@ Partial Friend Class ExportForm
         If IO.File.Exists(LABEL_OUTPPUTNAME.Text) Then
             ' 6 is the Yes result of a Yes/No message box. Any other answer leaves the existing
             ' output file untouched and skips the export.
-            If CInt(MessageService.NWMyHGJwON(MenuHost.MenuHostInstance.C848kF4LvA, MenuHost.MenuHostInstance.gVO8HPvBHA, SettingsHolder.AppSettings.PtS43IsV0e, MsgBoxStyle.YesNo, 25, New String() {LABEL_OUTPPUTNAME.Text})) <> 6 Then Exit Sub
+            If CInt(Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 25, New String() {LABEL_OUTPPUTNAME.Text})) <> 6 Then Exit Sub
         End If
 
 
         Dim savexmlfilename As String = ""
         ' The intermediate XML goes to the temporary directory under the device file's own name
         ' and extension. The stylesheet is applied to that file, not to the device file.
-        savexmlfilename = FileModule.GetTemporaryDirectory() & FileModule.GetFileAndExt(SharedData.GetDevice_PathAndCompleteName(RuntimeContext.ActiveDevice.bDd8apkoMJ))
+        savexmlfilename = FileModule.GetTemporaryDirectory() & FileModule.GetFileAndExt(SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice))
         Dim Cws As New Data.DataSet
-        If SharedData.MyReadXML_general(RemoteManager, Cws, SharedData.GetDevice_PathAndCompleteName(RuntimeContext.ActiveDevice.bDd8apkoMJ), risposta, Risposta1) Then
+        If SharedVars.ECTDevicesXMLClassObj.MyReadXML_general(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, Cws, SharedVars.ECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(extern_shared_IndiceDevice), risposta, Risposta1) Then
             ' Only Channels is processed before descriptors are removed. The calibration tables
             ' are processed after the removal loop, on the remaining rows.
             If Cws.Tables.Contains("Channels") Then
-                RuntimeContext.ActiveDevice.uSF8xQciVR(Cws, "Channels", languageIndex, useAsap3DisplayId, useAsap3Name)
+                uSF8xQciVR(Cws, "Channels", languageIndex, useAsap3DisplayId, useAsap3Name)
             End If
             Dim controllo As Boolean = False
             ' AcceptChanges at the end of a pass takes the deleted CalibrationTypes row out of
@@ -761,7 +761,7 @@ Partial Friend Class ExportForm
                             For Each righe As System.Data.DataRow In Cws.Tables("CalibrationMaps").Select("CalibrationTypeID = '" & DESCRITTORE & "'")
                                 righe.Delete()
                             Next
-                            RuntimeContext.ActiveDevice.uSF8xQciVR(Cws, "CalibrationMaps", languageIndex, useAsap3DisplayId, useAsap3Name)
+                            uSF8xQciVR(Cws, "CalibrationMaps", languageIndex, useAsap3DisplayId, useAsap3Name)
                         End If
                         If Cws.Tables.Contains("CalibrationCuboids") Then
                             For Each righe2 As System.Data.DataRow In Cws.Tables("CalibrationCuboids").Select("CalibrationTypeID = '" & DESCRITTORE & "'")
@@ -786,22 +786,22 @@ Partial Friend Class ExportForm
                 Next
             Loop Until Not controllo
             If Cws.Tables.Contains("CalibrationLimits") Then
-                RuntimeContext.ActiveDevice.uSF8xQciVR(Cws, "CalibrationLimits", languageIndex, useAsap3DisplayId, useAsap3Name)
+                uSF8xQciVR(Cws, "CalibrationLimits", languageIndex, useAsap3DisplayId, useAsap3Name)
             End If
             If Cws.Tables.Contains("CalibrationValues") Then
-                RuntimeContext.ActiveDevice.uSF8xQciVR(Cws, "CalibrationValues", languageIndex, useAsap3DisplayId, useAsap3Name)
+                uSF8xQciVR(Cws, "CalibrationValues", languageIndex, useAsap3DisplayId, useAsap3Name)
             End If
             If Cws.Tables.Contains("CalibrationCurves") Then
-                RuntimeContext.ActiveDevice.uSF8xQciVR(Cws, "CalibrationCurves", languageIndex, useAsap3DisplayId, useAsap3Name)
+                uSF8xQciVR(Cws, "CalibrationCurves", languageIndex, useAsap3DisplayId, useAsap3Name)
             End If
             If Cws.Tables.Contains("CalibrationMaps") Then
-                RuntimeContext.ActiveDevice.uSF8xQciVR(Cws, "CalibrationMaps", languageIndex, useAsap3DisplayId, useAsap3Name)
+                uSF8xQciVR(Cws, "CalibrationMaps", languageIndex, useAsap3DisplayId, useAsap3Name)
             End If
             If Cws.Tables.Contains("CalibrationCuboids") Then
-                RuntimeContext.ActiveDevice.uSF8xQciVR(Cws, "CalibrationCuboids", languageIndex, useAsap3DisplayId, useAsap3Name)
+                uSF8xQciVR(Cws, "CalibrationCuboids", languageIndex, useAsap3DisplayId, useAsap3Name)
             End If
             If Cws.Tables.Contains("CalibrationSharedAxes") Then
-                RuntimeContext.ActiveDevice.uSF8xQciVR(Cws, "CalibrationSharedAxes", languageIndex, useAsap3DisplayId, useAsap3Name)
+                uSF8xQciVR(Cws, "CalibrationSharedAxes", languageIndex, useAsap3DisplayId, useAsap3Name)
             End If
 
             DeviceApi.CalibrationTools.GKUgWx7exT(Cws)
@@ -894,7 +894,7 @@ Partial Friend Class ExportForm
                         If Cws.Tables(tableIndex).Rows.Count > 0 Then
                             ' With this setting on, rows whose Open column is False are deleted.
                             ' Tables without an Open column keep every row.
-                            If SettingsHolder.AppSettings.Neh4KnMkfI Then
+                            If AppSettings.Neh4KnMkfI Then
                                 If Cws.Tables(tableIndex).Columns.Contains("Open") Then
                                     For Each SROW As System.Data.DataRow In Cws.Tables(tableIndex).Rows
                                         ' Reading Item on a row marked Deleted throws
@@ -1052,7 +1052,7 @@ Partial Friend Class ExportForm
             newIDROW.Item("Desc") = ""
             Cws.AcceptChanges()
             ' eseguire conversione secondo xlst
-            SharedData.MyWriteXML_general(RemoteManager, Cws, savexmlfilename, Data.XmlWriteMode.WriteSchema, risposta)
+            SharedVars.ECTDevicesXMLClassObj.MyWriteXML_general(SharedVars.MyRemotableDatabaseManagementInterfaceObj, Cws, savexmlfilename, Data.XmlWriteMode.WriteSchema, risposta, 0)
         End If
         ' The dataset is not needed for the transform, which reads the temporary file written
         ' above.
@@ -1082,19 +1082,19 @@ Partial Friend Class ExportForm
             System.Windows.Forms.Cursor.Current = Cursors.Default
             ' Write "success" notification in message box
             Dim SS() As String = New String() {LABEL_OUTPPUTNAME.Text}
-            MessageService.NWMyHGJwON(MenuHost.MenuHostInstance.C848kF4LvA, MenuHost.MenuHostInstance.gVO8HPvBHA, SettingsHolder.AppSettings.PtS43IsV0e, MsgBoxStyle.OkOnly, 73, SS)
+            Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 73, SS)
         Catch ex As Exception
             ' If there were errors, then write error notification in message box
             System.Windows.Forms.Cursor.Current = Cursors.Default
             Dim SS() As String = New String() {ex.Message}
-            MessageService.NWMyHGJwON(MenuHost.MenuHostInstance.C848kF4LvA, MenuHost.MenuHostInstance.gVO8HPvBHA, SettingsHolder.AppSettings.PtS43IsV0e, MsgBoxStyle.OkOnly, 76, SS)
+            Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.OkOnly, 76, SS)
         End Try
         ' The value stored is the inverse of the open-only flag: "0" when it is set, "1"
         ' otherwise. It is stored whether or not the transform succeeded.
-        If SettingsHolder.AppSettings.Neh4KnMkfI Then
-            SharedData.Salva_Settaggi(RemoteManager, CurrentUserName, "HTML", "ExportAllVariables", 0.ToString, False, False)
+        If AppSettings.Neh4KnMkfI Then
+            SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "HTML", "ExportAllVariables", 0.ToString, False, False)
         Else
-            SharedData.Salva_Settaggi(RemoteManager, CurrentUserName, "HTML", "ExportAllVariables", 1.ToString, False, False)
+            SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "HTML", "ExportAllVariables", 1.ToString, False, False)
         End If
 
     End Sub
@@ -1102,25 +1102,25 @@ Partial Friend Class ExportForm
     ' salva
     Private Sub SalvaADB(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles COMMAND_save.Click
         '' Salva i DataTable nel Data-Base
-        DeviceApi.CalibrationTools.xYQr75mjAW(channelsChecker.SymbolNames)
-        DeviceApi.CalibrationTools.xYQr75mjAW(valuesChecker.SymbolNames)
-        DeviceApi.CalibrationTools.xYQr75mjAW(curvesChecker.SymbolNames)
-        DeviceApi.CalibrationTools.xYQr75mjAW(mapsChecker.SymbolNames)
-        DeviceApi.CalibrationTools.xYQr75mjAW(cuboidsChecker.SymbolNames)
-        If sharedAxesChecker IsNot Nothing Then DeviceApi.CalibrationTools.xYQr75mjAW(sharedAxesChecker.SymbolNames)
+        channelsChecker.SymbolNames.EndEdit()
+        valuesChecker.SymbolNames.EndEdit()
+        curvesChecker.SymbolNames.EndEdit()
+        mapsChecker.SymbolNames.EndEdit()
+        cuboidsChecker.SymbolNames.EndEdit()
+        If sharedAxesChecker IsNot Nothing Then sharedAxesChecker.SymbolNames.EndEdit()
 
-        DeviceApi.CalibrationTools.u5AIB32iyw()
-        DeviceApi.CalibrationTools.KjcgJiOWpO(False, ServerNodes(0).ECTCommObj.DevIDVAR(RuntimeContext.ActiveDevice.NOl85yVJ84).ElfOriented)
+        Validate()
+        frmDeviceEditor.SaveProject(False, 0)
         ' Buttons are refreshed after saving, so Save turns off and Export can turn on once
         ' nothing is pending.
         UpdateExportButtons()
         '' Ricarica il DataSet salvato
-        DeviceApi.CalibrationTools.AcxrsexKtV(channelsChecker.SymbolNames)
-        DeviceApi.CalibrationTools.AcxrsexKtV(valuesChecker.SymbolNames)
-        DeviceApi.CalibrationTools.AcxrsexKtV(curvesChecker.SymbolNames)
-        DeviceApi.CalibrationTools.AcxrsexKtV(mapsChecker.SymbolNames)
-        DeviceApi.CalibrationTools.AcxrsexKtV(cuboidsChecker.SymbolNames)
-        If sharedAxesChecker IsNot Nothing Then DeviceApi.CalibrationTools.AcxrsexKtV(sharedAxesChecker.SymbolNames)
+        channelsChecker.SymbolNames.Refresh()
+        valuesChecker.SymbolNames.Refresh()
+        curvesChecker.SymbolNames.Refresh()
+        mapsChecker.SymbolNames.Refresh()
+        cuboidsChecker.SymbolNames.Refresh()
+        If sharedAxesChecker IsNot Nothing Then sharedAxesChecker.SymbolNames.Refresh()
 
     End Sub
 
@@ -1132,7 +1132,7 @@ Partial Friend Class ExportForm
         ' Skipped while loading so the checkers are built once, after all options are read.
         If isLoading Then Exit Sub
         Try
-            SettingsHolder.AppSettings.unk4eMyFUe = False
+            AppSettings.unk4eMyFUe = False
             System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
 
             ' Channels selector --------------------------------------------------------------------------------------------------------------------------------------
@@ -1142,7 +1142,7 @@ Partial Friend Class ExportForm
             channelsChecker.Name = "channels"
             AddHandler channelsChecker.NotificainUILaSituazioneDelleValidazioni, AddressOf RefreshValidationStatus
             channelsChecker.Dock = DockStyle.Fill
-            channelsChecker.Tabella = RuntimeContext.ActiveDevice.dDD8P0C9Cv.Tables("Channels")
+            channelsChecker.Tabella = DeviceDataSet.Tables("Channels")
             If useAsap3DisplayId Or useAsap3Name Then
                 ' ReDim without Preserve gives fresh entries. Upper bound 3 means four columns
                 ' (FactoryName, VarNameL, ASAPName, Exportable or Open); upper bound 2 leaves out
@@ -1154,7 +1154,7 @@ Partial Friend Class ExportForm
 
             Dim Ary1 As Integer = 0
             channelsChecker.LegalNamesList(Ary1).Name = "FactoryName"
-            channelsChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing)
+            channelsChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing)
             channelsChecker.LegalNamesList(Ary1).Unique = True
             channelsChecker.LegalNamesList(Ary1).Editable = False
             channelsChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.checkFormEmptyNotAllowed
@@ -1162,7 +1162,7 @@ Partial Friend Class ExportForm
             Ary1 += 1
             ' Example: language index 1 gives the column "VarNameL1".
             channelsChecker.LegalNamesList(Ary1).Name = "VarNameL" & Trim(Str(languageIndex))
-            channelsChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_NAMES", Nothing)
+            channelsChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_NAMES", Nothing)
             channelsChecker.LegalNamesList(Ary1).Unique = True
             channelsChecker.LegalNamesList(Ary1).Editable = True
             channelsChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.checkFormEmptyNotAllowed
@@ -1170,7 +1170,7 @@ Partial Friend Class ExportForm
             If useAsap3DisplayId Or useAsap3Name Then
                 Ary1 += 1
                 channelsChecker.LegalNamesList(Ary1).Name = "ASAPName"
-                channelsChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_ASAP3", Nothing)
+                channelsChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_ASAP3", Nothing)
                 channelsChecker.LegalNamesList(Ary1).Unique = True
                 channelsChecker.LegalNamesList(Ary1).Editable = True
                 ' Names and factory names must not be empty, but the ASAP name may be.
@@ -1181,16 +1181,16 @@ Partial Friend Class ExportForm
             ' it inside each case; both end at the array's upper bound.
             Ary1 += 1
             Select Case activeMode
-                Case SettingsHolder.AppSettings.ExportMode.Export
+                Case AppSettings.ExportMode.Export
                     channelsChecker.LegalNamesList(Ary1).Name = "Exportable"
-                    channelsChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_EXPORTABLE", Nothing)
+                    channelsChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_EXPORTABLE", Nothing)
                     channelsChecker.LegalNamesList(Ary1).Unique = True
                     channelsChecker.LegalNamesList(Ary1).Editable = True
                     channelsChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.none
                     channelsChecker.LegalNamesList(Ary1).DisplayIndex = Ary1
-                Case SettingsHolder.AppSettings.ExportMode.Exporthtml
+                Case AppSettings.ExportMode.Exporthtml
                     channelsChecker.LegalNamesList(Ary1).Name = "Open"
-                    channelsChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing)
+                    channelsChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing)
                     channelsChecker.LegalNamesList(Ary1).Unique = True
                     channelsChecker.LegalNamesList(Ary1).Editable = True
                     channelsChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.none
@@ -1213,9 +1213,9 @@ Partial Friend Class ExportForm
             ' Values selector --------------------------------------------------------------------------------------------------------------------------------------
             Dim valuesfilter As String = "(CalibrationTypeID = '" & selectedDescriptors(0) & "') And "
             Select Case activeMode
-                Case SettingsHolder.AppSettings.ExportMode.Export
+                Case AppSettings.ExportMode.Export
 
-                Case SettingsHolder.AppSettings.ExportMode.Exporthtml
+                Case AppSettings.ExportMode.Exporthtml
                     If Descrittori.SelectedIndex = 0 Then
                         valuesfilter = ""
                     End If
@@ -1223,12 +1223,12 @@ Partial Friend Class ExportForm
             End Select
             ' If the table is missing, this checker keeps its previous value, Nothing on the first
             ' build.
-            If RuntimeContext.ActiveDevice.dDD8P0C9Cv.Tables.Contains("CalibrationValues") Then
+            If DeviceDataSet.Tables.Contains("CalibrationValues") Then
                 valuesChecker = New CheckNameFormat
                 valuesChecker.Name = "values"
                 AddHandler valuesChecker.NotificainUILaSituazioneDelleValidazioni, AddressOf RefreshValidationStatus
                 valuesChecker.Dock = DockStyle.Fill
-                valuesChecker.Tabella = RuntimeContext.ActiveDevice.dDD8P0C9Cv.Tables("CalibrationValues")
+                valuesChecker.Tabella = DeviceDataSet.Tables("CalibrationValues")
                 If useAsap3DisplayId Or useAsap3Name Then
                     ReDim valuesChecker.LegalNamesList(3)
                 Else
@@ -1237,14 +1237,14 @@ Partial Friend Class ExportForm
 
                 Ary1 = 0
                 valuesChecker.LegalNamesList(Ary1).Name = "FactoryName"
-                valuesChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing)
+                valuesChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing)
                 valuesChecker.LegalNamesList(Ary1).Unique = True
                 valuesChecker.LegalNamesList(Ary1).Editable = False
                 valuesChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.checkFormEmptyNotAllowed
                 valuesChecker.LegalNamesList(Ary1).DisplayIndex = Ary1
                 Ary1 = Ary1 + 1
                 valuesChecker.LegalNamesList(Ary1).Name = "VarNameL" & Trim(Str(languageIndex))
-                valuesChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_NAMES", Nothing)
+                valuesChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_NAMES", Nothing)
                 valuesChecker.LegalNamesList(Ary1).Unique = True
                 valuesChecker.LegalNamesList(Ary1).Editable = True
                 valuesChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.checkFormEmptyNotAllowed
@@ -1252,25 +1252,25 @@ Partial Friend Class ExportForm
                 If useAsap3DisplayId Or useAsap3Name Then
                     Ary1 = Ary1 + 1
                     valuesChecker.LegalNamesList(Ary1).Name = "ASAPName"
-                    valuesChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_ASAP3", Nothing)
+                    valuesChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_ASAP3", Nothing)
                     valuesChecker.LegalNamesList(Ary1).Unique = True
                     valuesChecker.LegalNamesList(Ary1).Editable = True
                     valuesChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.checkFormEmptyAllowed
                     valuesChecker.LegalNamesList(Ary1).DisplayIndex = Ary1
                 End If
                 Select Case activeMode
-                    Case SettingsHolder.AppSettings.ExportMode.Export
+                    Case AppSettings.ExportMode.Export
                         Ary1 = Ary1 + 1
                         valuesChecker.LegalNamesList(Ary1).Name = "Exportable"
-                        valuesChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_EXPORTABLE", Nothing)
+                        valuesChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_EXPORTABLE", Nothing)
                         valuesChecker.LegalNamesList(Ary1).Unique = True
                         valuesChecker.LegalNamesList(Ary1).Editable = True
                         valuesChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.none
                         valuesChecker.LegalNamesList(Ary1).DisplayIndex = Ary1
-                    Case SettingsHolder.AppSettings.ExportMode.Exporthtml
+                    Case AppSettings.ExportMode.Exporthtml
                         Ary1 = Ary1 + 1
                         valuesChecker.LegalNamesList(Ary1).Name = "Open"
-                        valuesChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing)
+                        valuesChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing)
                         valuesChecker.LegalNamesList(Ary1).Unique = True
                         valuesChecker.LegalNamesList(Ary1).Editable = True
                         valuesChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.none
@@ -1289,12 +1289,12 @@ Partial Friend Class ExportForm
                 valuesChecker.InFaseDiCaricamento = False
             End If
             ' sharedaxes selector -----------------------------------------------------------------------------------------------------------------------------------
-            If RuntimeContext.ActiveDevice.dDD8P0C9Cv.Tables.Contains("CalibrationSharedAxes") Then
+            If DeviceDataSet.Tables.Contains("CalibrationSharedAxes") Then
                 sharedAxesChecker = New CheckNameFormat
                 sharedAxesChecker.Name = "sharedaxes"
                 AddHandler sharedAxesChecker.NotificainUILaSituazioneDelleValidazioni, AddressOf RefreshValidationStatus
                 sharedAxesChecker.Dock = DockStyle.Fill
-                sharedAxesChecker.Tabella = RuntimeContext.ActiveDevice.dDD8P0C9Cv.Tables("CalibrationSharedAxes")
+                sharedAxesChecker.Tabella = DeviceDataSet.Tables("CalibrationSharedAxes")
                 If useAsap3DisplayId Or useAsap3Name Then
                     ReDim sharedAxesChecker.LegalNamesList(3)
                 Else
@@ -1303,14 +1303,14 @@ Partial Friend Class ExportForm
 
                 Ary1 = 0
                 sharedAxesChecker.LegalNamesList(Ary1).Name = "FactoryName"
-                sharedAxesChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing)
+                sharedAxesChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing)
                 sharedAxesChecker.LegalNamesList(Ary1).Unique = True
                 sharedAxesChecker.LegalNamesList(Ary1).Editable = False
                 sharedAxesChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.checkFormEmptyNotAllowed
                 sharedAxesChecker.LegalNamesList(Ary1).DisplayIndex = Ary1
                 Ary1 = Ary1 + 1
                 sharedAxesChecker.LegalNamesList(Ary1).Name = "VarNameL" & Trim(Str(languageIndex))
-                sharedAxesChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_NAMES", Nothing)
+                sharedAxesChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_NAMES", Nothing)
                 sharedAxesChecker.LegalNamesList(Ary1).Unique = True
                 sharedAxesChecker.LegalNamesList(Ary1).Editable = True
                 sharedAxesChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.checkFormEmptyNotAllowed
@@ -1318,25 +1318,25 @@ Partial Friend Class ExportForm
                 If useAsap3DisplayId Or useAsap3Name Then
                     Ary1 = Ary1 + 1
                     sharedAxesChecker.LegalNamesList(Ary1).Name = "ASAPName"
-                    sharedAxesChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_ASAP3", Nothing)
+                    sharedAxesChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_ASAP3", Nothing)
                     sharedAxesChecker.LegalNamesList(Ary1).Unique = True
                     sharedAxesChecker.LegalNamesList(Ary1).Editable = True
                     sharedAxesChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.checkFormEmptyAllowed
                     sharedAxesChecker.LegalNamesList(Ary1).DisplayIndex = Ary1
                 End If
                 Select Case activeMode
-                    Case SettingsHolder.AppSettings.ExportMode.Export
+                    Case AppSettings.ExportMode.Export
                         Ary1 = Ary1 + 1
                         sharedAxesChecker.LegalNamesList(Ary1).Name = "Exportable"
-                        sharedAxesChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_EXPORTABLE", Nothing)
+                        sharedAxesChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_EXPORTABLE", Nothing)
                         sharedAxesChecker.LegalNamesList(Ary1).Unique = True
                         sharedAxesChecker.LegalNamesList(Ary1).Editable = True
                         sharedAxesChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.none
                         sharedAxesChecker.LegalNamesList(Ary1).DisplayIndex = Ary1
-                    Case SettingsHolder.AppSettings.ExportMode.Exporthtml
+                    Case AppSettings.ExportMode.Exporthtml
                         Ary1 = Ary1 + 1
                         sharedAxesChecker.LegalNamesList(Ary1).Name = "Open"
-                        sharedAxesChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing)
+                        sharedAxesChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing)
                         sharedAxesChecker.LegalNamesList(Ary1).Unique = True
                         sharedAxesChecker.LegalNamesList(Ary1).Editable = True
                         sharedAxesChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.none
@@ -1360,12 +1360,12 @@ Partial Friend Class ExportForm
             End If
 
             ' Curves selector -----------------------------------------------------------------------------------------------------------------------------------
-            If RuntimeContext.ActiveDevice.dDD8P0C9Cv.Tables.Contains("CalibrationCurves") Then
+            If DeviceDataSet.Tables.Contains("CalibrationCurves") Then
                 curvesChecker = New CheckNameFormat
                 curvesChecker.Name = "curves"
                 AddHandler curvesChecker.NotificainUILaSituazioneDelleValidazioni, AddressOf RefreshValidationStatus
                 curvesChecker.Dock = DockStyle.Fill
-                curvesChecker.Tabella = RuntimeContext.ActiveDevice.dDD8P0C9Cv.Tables("CalibrationCurves")
+                curvesChecker.Tabella = DeviceDataSet.Tables("CalibrationCurves")
                 If useAsap3DisplayId Or useAsap3Name Then
                     ReDim curvesChecker.LegalNamesList(3)
                 Else
@@ -1374,14 +1374,14 @@ Partial Friend Class ExportForm
 
                 Ary1 = 0
                 curvesChecker.LegalNamesList(Ary1).Name = "FactoryName"
-                curvesChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing)
+                curvesChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing)
                 curvesChecker.LegalNamesList(Ary1).Unique = True
                 curvesChecker.LegalNamesList(Ary1).Editable = False
                 curvesChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.checkFormEmptyNotAllowed
                 curvesChecker.LegalNamesList(Ary1).DisplayIndex = Ary1
                 Ary1 = Ary1 + 1
                 curvesChecker.LegalNamesList(Ary1).Name = "VarNameL" & Trim(Str(languageIndex))
-                curvesChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_NAMES", Nothing)
+                curvesChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_NAMES", Nothing)
                 curvesChecker.LegalNamesList(Ary1).Unique = True
                 curvesChecker.LegalNamesList(Ary1).Editable = True
                 curvesChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.checkFormEmptyNotAllowed
@@ -1389,25 +1389,25 @@ Partial Friend Class ExportForm
                 If useAsap3DisplayId Or useAsap3Name Then
                     Ary1 = Ary1 + 1
                     curvesChecker.LegalNamesList(Ary1).Name = "ASAPName"
-                    curvesChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_ASAP3", Nothing)
+                    curvesChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_ASAP3", Nothing)
                     curvesChecker.LegalNamesList(Ary1).Unique = True
                     curvesChecker.LegalNamesList(Ary1).Editable = True
                     curvesChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.checkFormEmptyAllowed
                     curvesChecker.LegalNamesList(Ary1).DisplayIndex = Ary1
                 End If
                 Select Case activeMode
-                    Case SettingsHolder.AppSettings.ExportMode.Export
+                    Case AppSettings.ExportMode.Export
                         Ary1 = Ary1 + 1
                         curvesChecker.LegalNamesList(Ary1).Name = "Exportable"
-                        curvesChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_EXPORTABLE", Nothing)
+                        curvesChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_EXPORTABLE", Nothing)
                         curvesChecker.LegalNamesList(Ary1).Unique = True
                         curvesChecker.LegalNamesList(Ary1).Editable = True
                         curvesChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.none
                         curvesChecker.LegalNamesList(Ary1).DisplayIndex = Ary1
-                    Case SettingsHolder.AppSettings.ExportMode.Exporthtml
+                    Case AppSettings.ExportMode.Exporthtml
                         Ary1 = Ary1 + 1
                         curvesChecker.LegalNamesList(Ary1).Name = "Open"
-                        curvesChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing)
+                        curvesChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing)
                         curvesChecker.LegalNamesList(Ary1).Unique = True
                         curvesChecker.LegalNamesList(Ary1).Editable = True
                         curvesChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.none
@@ -1427,12 +1427,12 @@ Partial Friend Class ExportForm
             End If
 
             ' Maps selector --------------------------------------------------------------------------------------------------------------------------------------
-            If RuntimeContext.ActiveDevice.dDD8P0C9Cv.Tables.Contains("CalibrationMaps") Then
+            If DeviceDataSet.Tables.Contains("CalibrationMaps") Then
                 mapsChecker = New CheckNameFormat
                 mapsChecker.Name = "maps"
                 AddHandler mapsChecker.NotificainUILaSituazioneDelleValidazioni, AddressOf RefreshValidationStatus
                 mapsChecker.Dock = DockStyle.Fill
-                mapsChecker.Tabella = RuntimeContext.ActiveDevice.dDD8P0C9Cv.Tables("CalibrationMaps")
+                mapsChecker.Tabella = DeviceDataSet.Tables("CalibrationMaps")
                 If useAsap3DisplayId Or useAsap3Name Then
                     ReDim mapsChecker.LegalNamesList(3)
                 Else
@@ -1441,14 +1441,14 @@ Partial Friend Class ExportForm
 
                 Ary1 = 0
                 mapsChecker.LegalNamesList(Ary1).Name = "FactoryName"
-                mapsChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing)
+                mapsChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing)
                 mapsChecker.LegalNamesList(Ary1).Unique = True
                 mapsChecker.LegalNamesList(Ary1).Editable = False
                 mapsChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.checkFormEmptyNotAllowed
                 mapsChecker.LegalNamesList(Ary1).DisplayIndex = Ary1
                 Ary1 = Ary1 + 1
                 mapsChecker.LegalNamesList(Ary1).Name = "VarNameL" & Trim(Str(languageIndex))
-                mapsChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_NAMES", Nothing)
+                mapsChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_NAMES", Nothing)
                 mapsChecker.LegalNamesList(Ary1).Unique = True
                 mapsChecker.LegalNamesList(Ary1).Editable = True
                 mapsChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.checkFormEmptyNotAllowed
@@ -1456,25 +1456,25 @@ Partial Friend Class ExportForm
                 If useAsap3DisplayId Or useAsap3Name Then
                     Ary1 = Ary1 + 1
                     mapsChecker.LegalNamesList(Ary1).Name = "ASAPName"
-                    mapsChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_ASAP3", Nothing)
+                    mapsChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_ASAP3", Nothing)
                     mapsChecker.LegalNamesList(Ary1).Unique = True
                     mapsChecker.LegalNamesList(Ary1).Editable = True
                     mapsChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.checkFormEmptyAllowed
                     mapsChecker.LegalNamesList(Ary1).DisplayIndex = Ary1
                 End If
                 Select Case activeMode
-                    Case SettingsHolder.AppSettings.ExportMode.Export
+                    Case AppSettings.ExportMode.Export
                         Ary1 = Ary1 + 1
                         mapsChecker.LegalNamesList(Ary1).Name = "Exportable"
-                        mapsChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_EXPORTABLE", Nothing)
+                        mapsChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_EXPORTABLE", Nothing)
                         mapsChecker.LegalNamesList(Ary1).Unique = True
                         mapsChecker.LegalNamesList(Ary1).Editable = True
                         mapsChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.none
                         mapsChecker.LegalNamesList(Ary1).DisplayIndex = Ary1
-                    Case SettingsHolder.AppSettings.ExportMode.Exporthtml
+                    Case AppSettings.ExportMode.Exporthtml
                         Ary1 = Ary1 + 1
                         mapsChecker.LegalNamesList(Ary1).Name = "Open"
-                        mapsChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing)
+                        mapsChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing)
                         mapsChecker.LegalNamesList(Ary1).Unique = True
                         mapsChecker.LegalNamesList(Ary1).Editable = True
                         mapsChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.none
@@ -1494,12 +1494,12 @@ Partial Friend Class ExportForm
             End If
 
             ' Cuboids selector --------------------------------------------------------------------------------------------------------------------------------------
-            If RuntimeContext.ActiveDevice.dDD8P0C9Cv.Tables.Contains("CalibrationCuboids") Then
+            If DeviceDataSet.Tables.Contains("CalibrationCuboids") Then
                 cuboidsChecker = New CheckNameFormat
                 cuboidsChecker.Name = "cuboids"
                 AddHandler cuboidsChecker.NotificainUILaSituazioneDelleValidazioni, AddressOf RefreshValidationStatus
                 cuboidsChecker.Dock = DockStyle.Fill
-                cuboidsChecker.Tabella = RuntimeContext.ActiveDevice.dDD8P0C9Cv.Tables("CalibrationCuboids")
+                cuboidsChecker.Tabella = DeviceDataSet.Tables("CalibrationCuboids")
                 If useAsap3DisplayId Or useAsap3Name Then
                     ReDim cuboidsChecker.LegalNamesList(3)
                 Else
@@ -1508,14 +1508,14 @@ Partial Friend Class ExportForm
 
                 Ary1 = 0
                 cuboidsChecker.LegalNamesList(Ary1).Name = "FactoryName"
-                cuboidsChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing)
+                cuboidsChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_FACTORYNAME", Nothing)
                 cuboidsChecker.LegalNamesList(Ary1).Unique = True
                 cuboidsChecker.LegalNamesList(Ary1).Editable = False
                 cuboidsChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.checkFormEmptyNotAllowed
                 cuboidsChecker.LegalNamesList(Ary1).DisplayIndex = Ary1
                 Ary1 = Ary1 + 1
                 cuboidsChecker.LegalNamesList(Ary1).Name = "VarNameL" & Trim(Str(languageIndex))
-                cuboidsChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_NAMES", Nothing)
+                cuboidsChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_NAMES", Nothing)
                 cuboidsChecker.LegalNamesList(Ary1).Unique = True
                 cuboidsChecker.LegalNamesList(Ary1).Editable = True
                 cuboidsChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.checkFormEmptyNotAllowed
@@ -1523,25 +1523,25 @@ Partial Friend Class ExportForm
                 If useAsap3DisplayId Or useAsap3Name Then
                     Ary1 = Ary1 + 1
                     cuboidsChecker.LegalNamesList(Ary1).Name = "ASAPName"
-                    cuboidsChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_ASAP3", Nothing)
+                    cuboidsChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_ASAP3", Nothing)
                     cuboidsChecker.LegalNamesList(Ary1).Unique = True
                     cuboidsChecker.LegalNamesList(Ary1).Editable = True
                     cuboidsChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.checkFormEmptyAllowed
                     cuboidsChecker.LegalNamesList(Ary1).DisplayIndex = Ary1
                 End If
                 Select Case activeMode
-                    Case SettingsHolder.AppSettings.ExportMode.Export
+                    Case AppSettings.ExportMode.Export
                         Ary1 = Ary1 + 1
                         cuboidsChecker.LegalNamesList(Ary1).Name = "Exportable"
-                        cuboidsChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_EXPORTABLE", Nothing)
+                        cuboidsChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_EXPORTABLE", Nothing)
                         cuboidsChecker.LegalNamesList(Ary1).Unique = True
                         cuboidsChecker.LegalNamesList(Ary1).Editable = True
                         cuboidsChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.none
                         cuboidsChecker.LegalNamesList(Ary1).DisplayIndex = Ary1
-                    Case SettingsHolder.AppSettings.ExportMode.Exporthtml
+                    Case AppSettings.ExportMode.Exporthtml
                         Ary1 = Ary1 + 1
                         cuboidsChecker.LegalNamesList(Ary1).Name = "Open"
-                        cuboidsChecker.LegalNamesList(Ary1).InterfaceName = GetMenuText("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing)
+                        cuboidsChecker.LegalNamesList(Ary1).InterfaceName = GetLangItem("frmDeviceEditor", "LABEL_C_OPENVARIABLE", Nothing)
                         cuboidsChecker.LegalNamesList(Ary1).Unique = True
                         cuboidsChecker.LegalNamesList(Ary1).Editable = True
                         cuboidsChecker.LegalNamesList(Ary1).CheckType = Checktypeenum.none
@@ -1566,7 +1566,7 @@ Partial Friend Class ExportForm
             RefreshValidationStatus()
             TABS_namesformat.Visible = True
             System.Windows.Forms.Cursor.Current = Cursors.Default
-            SettingsHolder.AppSettings.unk4eMyFUe = True
+            AppSettings.unk4eMyFUe = True
         Catch ex As Exception
 
         End Try
@@ -1598,25 +1598,25 @@ Partial Friend Class ExportForm
         useAsap3DisplayId = replaceDisplayIdentifierWithAsap3Name.Checked
         ' Stored as "1" or "0", the format read back during load. The rebuild is needed because
         ' the column list depends on this option.
-        SharedData.Salva_Settaggi(RemoteManager, CurrentUserName, "ASAP2", "ReplaceDisplayIdentifierWithASAP3Name", MathModule.BoolToInt01(useAsap3DisplayId).ToString(), False, False)
+        SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "ASAP2", "ReplaceDisplayIdentifierWithASAP3Name", MathModule.BoolToInt01(useAsap3DisplayId).ToString(), False, False)
         RebuildCheckers()
     End Sub
 
     Private Sub ReplaceNameChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles replaceNameWithAsap3Name.CheckedChanged
         useAsap3Name = replaceNameWithAsap3Name.Checked
-        SharedData.Salva_Settaggi(RemoteManager, CurrentUserName, "ASAP2", "ReplaceNameWithASAP3Name", MathModule.BoolToInt01(useAsap3Name).ToString(), False, False)
+        SharedVars.ECTDevicesXMLClassObj.Salva_Settaggi(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyAlterParameter, SharedVars.extern_UserName, "ASAP2", "ReplaceNameWithASAP3Name", MathModule.BoolToInt01(useAsap3Name).ToString(), False, False)
         RebuildCheckers()
     End Sub
 
     Private Sub HtmlOpenOnlyChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CHECK_HTML_OPEN_ONLY.CheckedChanged
         ' It follows the same mode rule as load. The rebuild refreshes the grids for the new
         ' setting.
-        SettingsHolder.AppSettings.Neh4KnMkfI = CHECK_HTML_OPEN_ONLY.Checked
+        AppSettings.Neh4KnMkfI = CHECK_HTML_OPEN_ONLY.Checked
         Select Case activeMode
-            Case SettingsHolder.AppSettings.ExportMode.Exporthtml
-                SettingsHolder.AppSettings.uMv4qxd9Q9 = SettingsHolder.AppSettings.Neh4KnMkfI
-            Case SettingsHolder.AppSettings.ExportMode.Export
-                SettingsHolder.AppSettings.uMv4qxd9Q9 = True
+            Case AppSettings.ExportMode.Exporthtml
+                AppSettings.uMv4qxd9Q9 = AppSettings.Neh4KnMkfI
+            Case AppSettings.ExportMode.Export
+                AppSettings.uMv4qxd9Q9 = True
         End Select
         RebuildCheckers()
     End Sub
@@ -1625,7 +1625,7 @@ Partial Friend Class ExportForm
         ' CloseTimer is enabled in the designer at 250 ms, so this check runs from the start.
         ' Close raises FormClosing, which saves the settings, and any exception from it is
         ' ignored.
-        If AppStateHolder.AppState.DprZb4t0jF Then
+        If ChiusuraAutomatica Then
             Try
                 Close()
             Catch ex As Exception

@@ -173,8 +173,8 @@ Namespace fCLw40Oveky4EmgcmsmN
             ' The form stays disabled and hidden until RestoreAfterCompare runs on dialog close.
             Enabled = False
             Visible = False
-            With New CompareScriptsForm(CompareAnscript.ASAP2)
-                .SetCloseCallback(AddressOf RestoreAfterCompare)
+            With New Asap2Export.ExportForm(AppSettings.ExportMode.Export)
+                AddHandler .ExportFinished, AddressOf RestoreAfterCompare
                 .ShowDialog(Me)
             End With
         End Sub
@@ -182,8 +182,8 @@ Namespace fCLw40Oveky4EmgcmsmN
         Private Sub HTMLToolStripMenuItem_Click(ByVal e As Object, ByVal m As EventArgs) Handles HTMLToolStripMenuItem.Click
             Enabled = False
             Visible = False
-            With New CompareScriptsForm(CompareAnscript.HTML)
-                .SetCloseCallback(AddressOf RestoreAfterCompare)
+            With New Asap2Export.ExportForm(AppSettings.ExportMode.Exporthtml)
+                AddHandler .ExportFinished, AddressOf RestoreAfterCompare
                 .ShowDialog(Me)
             End With
         End Sub
