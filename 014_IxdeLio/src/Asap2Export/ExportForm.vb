@@ -447,19 +447,19 @@ Partial Friend Class ExportForm
         NF_Page5.Text = GetLangItem("frmDeviceEditor", "TAB_CUBOIDS", Nothing)
         NF_Page6.Text = GetLangItem("frmDeviceEditor", "TAB_SHAREDAXES", Nothing)
 
-        validationGB.Visible = Using_ELF_For_Validation
-        If AllowEdit Then
+        validationGB.Visible = frmDeviceEditor.DeviceSettingsList(frmDeviceEditor.DeviceKey).ElfOriented
+        If frmDeviceEditor.DeviceSettingsList(frmDeviceEditor.DeviceKey).ElfIsFullyValidated Then
             channelvalimage.Image = My.Resources.Good
         Else
             channelvalimage.Image = My.Resources.Wrong
         End If
-        If Connected Then
+        If frmDeviceEditor.DeviceSettingsList(frmDeviceEditor.DeviceKey).DescriptorsAreValidated Then
             calibvalimage.Image = My.Resources.Good
         Else
             calibvalimage.Image = My.Resources.Wrong
         End If
         ' A device that is not ELF-oriented never blocks Export through this flag.
-        validationPassed = ShowErrors Or (Not Using_ELF_For_Validation)
+        validationPassed = frmDeviceEditor.DeviceSettingsList(frmDeviceEditor.DeviceKey).ElfIsFullyValidated Or (Not frmDeviceEditor.DeviceSettingsList(frmDeviceEditor.DeviceKey).ElfOriented)
         ' The second row is the first row's height times 0 or 1. With 24 the group is 24 + 24 + 20
         ' = 68 high, or 24 + 0 + 20 = 44 with the row hidden.
         ValidationLayout.RowStyles(1).Height = ValidationLayout.RowStyles(0).Height * MathModule.BoolToInt01(AppSettings.ejT4go5Vb7)

@@ -34,9 +34,9 @@ Partial Friend Class frmDeviceEditor
 
     ''' <summary>The settings held for the device's key, made by CaricaDeviceSettings.</summary>
     Private ECTCommObj As New SyneBex("", False)
-    Private DeviceKey As String = ""
+    Friend DeviceKey As String = ""
 
-    Private ReadOnly Property DeviceSettingsList As Dictionary(Of String, CalneZa.DeviceMapClass)
+    Friend ReadOnly Property DeviceSettingsList As Dictionary(Of String, CalneZa.DeviceMapClass)
         Get
             Return ECTCommObj.DevIDVAR
         End Get
