@@ -137,7 +137,7 @@ Partial Public Class ArrayContainerControl
 
         ' Each layout takes its counts from its own binding sources; a value outside 0 to 3 leaves
         ' every count at 0.
-        Select Case eXIOhU2wV6H
+        Select Case _codTipo
             Case 0
                 intMyNOfRowSteps = CInt(ArrayArrayFix1BindingSource.Count)
             Case 1

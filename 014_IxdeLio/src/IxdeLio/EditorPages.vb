@@ -65,5 +65,40 @@ Module EditorPages
         Return ArrayPanel(3, frmDeviceEditor.Cuboids_Sfondo)
     End Function
 
+    ' The window's navigator handlers name the array panels as the first commit's ArrayGlobals does: variables
+    ' the shared axes (kind 0), calibrations the curves (kind 1), then, in the same order, tables the maps and
+    ' identifiers the cuboids.
+    Public Function VariablesEditor() As ArrayContainerControl
+        Return GetCalibrationSharedAxesControl()
+    End Function
+
+    Public Function VariablesBinding() As BindingSource
+        Return VariablesEditor().MyNavigator.BindingSource
+    End Function
+
+    Public Function CalibrationsEditor() As ArrayContainerControl
+        Return GetCalibrationCurvesControl()
+    End Function
+
+    Public Function CalibrationsBinding() As BindingSource
+        Return CalibrationsEditor().MyNavigator.BindingSource
+    End Function
+
+    Public Function TablesEditor() As ArrayContainerControl
+        Return GetCalibrationMapsControl()
+    End Function
+
+    Public Function TablesBinding() As BindingSource
+        Return TablesEditor().MyNavigator.BindingSource
+    End Function
+
+    Public Function IdentifiersEditor() As ArrayContainerControl
+        Return GetCalibrationCuboidsControl()
+    End Function
+
+    Public Function IdentifiersBinding() As BindingSource
+        Return IdentifiersEditor().MyNavigator.BindingSource
+    End Function
+
 End Module
 End Namespace
