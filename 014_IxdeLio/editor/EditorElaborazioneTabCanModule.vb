@@ -1,5 +1,3 @@
-' The window's file set only (EDITOR_WINDOW, see IxdeLio2.vbproj).
-#If EDITOR_WINDOW Then
 Namespace IxdeLio
 ''' <summary>The window's views of the device drawn again after the device was read again from its ELF.</summary>
 Module EditorElaborazioneTabCanModule
@@ -22,4 +20,3 @@ Module EditorElaborazioneTabCanModule
 
 End Module
 End Namespace
-#End If

@@ -1,7 +1,5 @@
 Imports System.IO
 
-' The window's file set only (EDITOR_WINDOW, see IxdeLio2.vbproj).
-#If EDITOR_WINDOW Then
 Namespace IxdeLio
 ''' <summary>
 ''' The editor's own settings kept between runs (its window writes them when it closes) and the request to
@@ -95,4 +93,3 @@ Module FunctionModule
 
 End Module
 End Namespace
-#End If

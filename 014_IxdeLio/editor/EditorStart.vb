@@ -53,11 +53,8 @@ Module EditorStart
             extern_shared_IndiceDevice = editIndex
             DeviceDataSet = device.DeviceDataSet
             DeviceFileName = device.DeviceFileName
-            ' EDITOR_WINDOW is defined once the window's files are in IxdeLio2.vbproj (see README).
-#If EDITOR_WINDOW Then
             Application.EnableVisualStyles()
             Application.Run(fCLw40Oveky4EmgcmsmN.frmDeviceEditor)
-#End If
         End Using
         Return EditorExitCode
     End Function

@@ -7,14 +7,14 @@ Public Module ECT32AgentLibrary
     ''' <summary>
     ''' Makes the start/stop object on the first call and reaches the agent through it: True when
     ''' InterfaceObj is the agent's object. When the agent does not answer, Bin\ECTCommAgent.exe is
-    ''' started and asked again for up to 10 s.
+    ''' started (by its full path: Mono starts no relative one) and asked again for up to 10 s.
     ''' </summary>
     Public Function Inizializzazione32AgentRemoting(ByRef StartStopObj As RemotableCOMMStartStopClass, ByRef InterfaceObj As RemotableCOMMInterface) As Boolean
         If StartStopObj Is Nothing Then StartStopObj = New RemotableCOMMStartStopClass
         If Not StartStopObj.InitRemoting(InterfaceObj) Then Return False
         If AgentAnswers(InterfaceObj) Then Return True
         Try
-            Process.Start(New ProcessStartInfo((GET_Directory_Installation_ECT("Bin") & "\ECTCommAgent.exe").Replace("\"c, IO.Path.DirectorySeparatorChar)) With {.UseShellExecute = False})
+            Process.Start(New ProcessStartInfo(IO.Path.GetFullPath((GET_Directory_Installation_ECT("Bin") & "\ECTCommAgent.exe").Replace("\"c, IO.Path.DirectorySeparatorChar))) With {.UseShellExecute = False})
         Catch ex As Exception
             SendDebugMessage(0, "Cannot start the communication agent: " & ex.Message)
             Return False
