@@ -42,9 +42,6 @@ Public Class IxdeLioEditorAsap2Tests
         Dim index As Integer = list.Tables("Devices").Rows.IndexOf(list.Tables("Devices").Select("DeviceName = 'PUMP'")(0))
         Dim a2l As String = Path.Combine(data.DataDir, "PUMP.a2l")
 
-        ' The comm agent the window's load asks (README: started by hand where the data folder is ".").
-        Dim agent As Process = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(Root, "Bin", "ECTCommAgent.exe") & """") With {.WorkingDirectory = data.DataDir, .UseShellExecute = False})
-        Thread.Sleep(3000)
         ' The editor's start (EditorStart.Main "/EDIT n") on its own thread, its window then asked to open the ASAP2 export.
         Dim editor As Assembly = Assembly.LoadFrom(Path.Combine(Root, "Bin", "IxdeLio2.exe"))
         Dim start As New Thread(Sub() editor.GetType("IxdeLio.EditorStart").GetMethod("Main", Flags).Invoke(Nothing, {New String() {"/EDIT", CStr(index)}})) With {.IsBackground = True}
@@ -88,6 +85,5 @@ Public Class IxdeLioEditorAsap2Tests
         ' The window let go without its closing question: the editor's start then ends.
         window.Invoke(Sub() window.Dispose())
         Assert.True(start.Join(30000))
-        agent.Kill()
     End Sub
 End Class
