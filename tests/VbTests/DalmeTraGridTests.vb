@@ -156,8 +156,11 @@ Public Class DalmeTraGridTests
         OpenMap(0)
         Dim grid As DataGridView = DalmeTraStart.Part(Of DataGridView)(window, "Grid_New")
         Dim shown = Function() String.Join(";", grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join(",", r.Cells.Cast(Of DataGridViewCell).Skip(1).Where(Function(c) c.OwningColumn.Visible).Select(Function(c) CStr(c.Value)))))
-        ' The breakpoints and values shown. BUTTON07 on the breakpoint 4: its column is hidden.
+        ' BUTTON04 on the breakpoint 4 turns the breakpoint editing on: its buttons show.
         grid.CurrentCell = grid.Rows(0).Cells(2)
+        Click("BUTTON04")
+        Assert.Equal({True, True, True}, {"BUTTON05", "BUTTON06", "BUTTON07"}.Select(Function(b) window.GetToolbarItemVisibility(window.ToolStripVettore.Items(b))))
+        ' The breakpoints and values shown. BUTTON07 deletes the breakpoint 4: its column is hidden.
         Click("BUTTON07")
         Assert.Equal("3,5;8,10;11,13", shown())
         ' BUTTON05 on the axis asks a new breakpoint, 6 typed: the hidden column takes it, its values extended.
@@ -175,6 +178,8 @@ Public Class DalmeTraGridTests
         answer.Stop()
         Assert.Equal("3,5,6;8,10,10;11,13,13", shown())
         Click("BUTTON09")
+        Click("BUTTON04")
+        Assert.False(window.GetToolbarItemVisibility(window.ToolStripVettore.Items("BUTTON05")))
     End Sub
 
     <Fact>

@@ -34,19 +34,19 @@ Partial Module CalibrationGridHelper
         If AppState.CalibrationGlobals.Calibrations(e).BPModificabileNelVettoreCorrente Then
             If Not IsEditingBPs(e) Then
 
-                ' When the table differs from its defaults, only BUTTON04 is enabled and the
+                ' When the table differs from its defaults, BUTTON04 stays released and the
                 ' method returns at once, skipping the grid panel update at the end.
                 If Not AreVectorDimensionsValid(e, m) Then
                     objsub = AppState.CalibrationGlobals.CalibrationMenus(e).ToolStripVettore.Items("BUTTON04")
-                    Call ToolbarHelpers.ToolbarItemHelper.EnableItem(objsub)
+                    Call ToolbarHelpers.ToolbarItemHelper.UncheckItem(objsub)
                     Exit Sub
                 End If
 
-                SetGridReadOnly(e, True)
+                SET_STATO_FASE_EDITAZIONE(e, True)
                 SetCorrectionControlsVisible(e, False)
 
                 objsub = AppState.CalibrationGlobals.CalibrationMenus(e).ToolStripVettore.Items("BUTTON04")
-                Call ToolbarHelpers.ToolbarItemHelper.DisableItem(objsub)
+                Call ToolbarHelpers.ToolbarItemHelper.CheckItem(objsub)
 
                 ' Each chart button that is still checked has its command dispatched here, before
                 ' the buttons are hidden below; hiding first would leave that command unrun.
@@ -104,12 +104,12 @@ Partial Module CalibrationGridHelper
                 ClearGridSelection(e)
             Else
 
-                SetGridReadOnly(e, False)
+                SET_STATO_FASE_EDITAZIONE(e, False)
 
                 SetCorrectionControlsVisible(e, True)
 
                 objsub = AppState.CalibrationGlobals.CalibrationMenus(e).ToolStripVettore.Items("BUTTON04")
-                Call ToolbarHelpers.ToolbarItemHelper.EnableItem(objsub)
+                Call ToolbarHelpers.ToolbarItemHelper.UncheckItem(objsub)
 
                 ' For a 3D object the 3D breakpoint panel is shown and the first row of
                 ' LayOutVettore collapsed; Refresh redraws the layout at once.

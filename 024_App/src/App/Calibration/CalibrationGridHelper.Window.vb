@@ -14,10 +14,6 @@ Partial Module CalibrationGridHelper
     ''' <summary>How held arrow keys repeat on the grid (0: no repeat).</summary>
     Public KeyRepeatMode As Integer
 
-    Public Sub SetGridReadOnly(ByVal calIndex As Integer, ByVal value As Boolean)
-        CalibrationMenus(calIndex).Grid_New.ReadOnly = value
-    End Sub
-
     ''' <summary>The headers of the current cell's row and column in red, the others plain.</summary>
     Public Sub HighlightSelectedRowColumn(ByVal calIndex As Integer)
         With CalibrationMenus(calIndex).Grid_Filter
