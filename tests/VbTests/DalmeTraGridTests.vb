@@ -201,7 +201,7 @@ Public Class DalmeTraGridTests
         ' The main window's timer pairs the loaded windows; the compare menu turns on the compare of raw values.
         Calibration.Comparison.ComparisonHelpers.RefreshMenus(False)
         Assert.Equal(1, AppState.CalibrationGlobals.Calibrations(0).finestra_confronto)
-        Calibration.Comparison.ComparisonHelpers.CycleCompareMode(ComparisonModes.COMPARE_DISPLAY_ID_VAL)
+        Calibration.Comparison.ComparisonHelpers.CycleCompareMode(ComparisonModes.COMPARE_TS_BB)
         SelectMap(0)
         SelectMap(1)
         For Each index As Integer In {0, 1}
@@ -211,5 +211,29 @@ Public Class DalmeTraGridTests
             ' The second value of the map's second row, 12 here and 20 there.
             Assert.Equal({"2,2"}, marked.ToArray())
         Next
+    End Sub
+    <Fact>
+    Public Sub CompareWithAReferenceFileMarksTheDifferingCells()
+        DalmeTraDevice.UseCalibrationDevice()
+        ' The reference file in a window of its own (File -> Load reference calibration), linked as that menu links it.
+        OpenMap(1, 8, 9, 10, 11, 20, 13)
+        OpenMap(0)
+        AppState.CalibrationGlobals.Calibrations(1).ReferenceCalibrationType = True
+        AppState.CalibrationGlobals.Calibrations(0).ReferenceCalibrationIndex = 1
+        AppState.CalibrationGlobals.Calibrations(0).ReferenceCalibrationLoaded = True
+        Try
+            Calibration.Comparison.ComparisonHelpers.RefreshMenus(False)
+            SelectMap(0)
+            Dim grid As DataGridView = DalmeTraStart.Part(Of DataGridView)(window, "Grid_New")
+            Dim marked = From row As DataGridViewRow In grid.Rows From cell As DataGridViewCell In row.Cells
+                         Where cell.Style.BackColor <> CalneZa.ECTConst.COLORE_VALORI AndAlso cell.Style.BackColor <> CalneZa.ECTConst.COLORE_INTESTAZIONI AndAlso Not cell.Style.BackColor.IsEmpty
+                         Select cell.RowIndex & "," & cell.ColumnIndex & "," & cell.Style.BackColor.Name
+            ' Only the value lower than the reference's (12 here, 20 there).
+            Assert.Equal({"2,2," & CalneZa.ECTConst.COLORE_MODIFICHE_MINUS.Name}, marked.ToArray())
+        Finally
+            AppState.CalibrationGlobals.Calibrations(1).ReferenceCalibrationType = False
+            AppState.CalibrationGlobals.Calibrations(0).ReferenceCalibrationLoaded = False
+            AppState.CalibrationGlobals.Calibrations(0).ReferenceCalibrationIndex = -1
+        End Try
     End Sub
 End Class

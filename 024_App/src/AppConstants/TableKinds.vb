@@ -41,15 +41,16 @@ Public Enum CalibrationTypeEnum As Integer
     EditorCalibration = 1
 End Enum
 
-''' <summary>How a window is compared with its compare window (Calibration.memberCompareMode).</summary>
+''' <summary>How a window is compared with its compare window (Calibration.memberCompareMode), as the
+''' main window's compare menu numbers its buttons: odd byte by byte (BB), even by physical value.</summary>
 Public Enum ComparisonModes As Integer
     COMPARE_OFF = 0
-    COMPARE_FACTORYNAME_CORR = 1
-    COMPARE_FACTORYNAME_BB = 2
-    COMPARE_DISPLAY_ID_VAL = 3
-    COMPARE_DISPLAY_ID_BB = 4
-    COMPARE_TS_VAL = 5
-    COMPARE_TS_BB = 6
+    COMPARE_TS_BB = 1
+    COMPARE_TS_VAL = 2
+    COMPARE_FACTORYNAME_BB = 3
+    COMPARE_FACTORYNAME_CORR = 4
+    COMPARE_DISPLAY_ID_BB = 5
+    COMPARE_DISPLAY_ID_VAL = 6
 End Enum
 
 ''' <summary>Where a device's addresses are resolved (SyneBex: 0 static table, 2 variable map).</summary>
@@ -98,9 +99,10 @@ Namespace DevExpressObjects
 End Namespace
 
 Namespace ECTClassFORM
-    ''' <summary>The compare modes that compare raw values and physical values.</summary>
+    ''' <summary>The compare modes of calibrations matched by address (the reference calibration's too)
+    ''' that compare raw values and physical values.</summary>
     Public Enum MemberCompareEnum As Integer
-        memberValue = ComparisonModes.COMPARE_DISPLAY_ID_VAL
+        memberValue = ComparisonModes.COMPARE_TS_BB
         memberPhysical = ComparisonModes.COMPARE_TS_VAL
     End Enum
 End Namespace
