@@ -151,4 +151,29 @@ Public Class DalmeTraTests
         Assert.False(File.Exists("OUT.XYZ"))
         Assert.False(cancelled)
     End Sub
+    <Fact>
+    Public Sub StartPanelListsTheRecentCalibrationsNewestFirst()
+        ' The recent calibrations a session left in the profile's workspace folder.
+        Dim recent As New DataSet("CalibrationEditorRecentWorkspaces")
+        Dim rows As DataTable = recent.Tables.Add("CalibrationContents")
+        For Each column As String In {"Date", "Category", "DeviceName", "DeviceDescription", "Mode", "CalibrationName", "CalibrationType", "CalibrationIndex", "CalibrationObjectIndex"}
+            rows.Columns.Add(column, If(column = "Date", GetType(Date), GetType(String)))
+        Next
+        rows.Rows.Add(New Date(2026, 1, 1), "1", "ENGINE", "New device", "0", Path.GetFullPath("OLD.TAB"), "MAIN", "0", "0")
+        rows.Rows.Add(New Date(2026, 2, 1), "1", "ENGINE", "New device", "0", Path.GetFullPath("NEW.TAB"), "MAIN", "0", "0")
+        Directory.CreateDirectory(Path.Combine("USER", "DEFAULT.USR", "Workspace"))
+        recent.WriteXml(Path.Combine("USER", "DEFAULT.USR", "Workspace", "CalibrationEditorRecentWorkspaces"), XmlWriteMode.WriteSchema)
+        Try
+            ' The start shows the start panel instead of the Opener, with the list.
+            Assert.True(CalibrationWorkspace.WorkspaceStorage.HasRecentWorkspaces())
+            Using start As New DalmeTra.Start
+                start.SetOptions(0)
+                Dim list As ListBox = CType(GetType(DalmeTra.Start).GetField("recentList", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(start), ListBox)
+                Assert.Equal({"NEW.TAB", "OLD.TAB"}, list.Items.Cast(Of String).Select(Function(item) item.Split(" "c)(0)))
+                Assert.Equal(0, list.SelectedIndex)
+            End Using
+        Finally
+            File.Delete(Path.Combine("USER", "DEFAULT.USR", "Workspace", "CalibrationEditorRecentWorkspaces"))
+        End Try
+    End Sub
 End Class

@@ -72,7 +72,8 @@ Public Class Opener
             If fromEcu.Checked Then
                 .BasicCalibrationInfo.TabelType = 1
                 CalibrationFiles.CalibrationLoader.LoadDeviceCalibrationTable(windowIndex, CInt(tableNumber.Value))
-                opened = True
+                ' The page is read as the workspace reads one: the table switch asks the line's permission key first.
+                opened = CalibrationFiles.CalibrationLoader.SwitchCalibrationTable(windowIndex, CInt(tableNumber.Value), App.Calibration.CalibrationGridHelper.GetEditableCalibrationCount(windowIndex, .Requested_Calibration_Type, deviceIndexes(deviceList.SelectedIndex)), .nome_descrittore, True)
             Else
                 .BasicCalibrationInfo.TabelType = 0
                 opened = CalibrationFiles.CalibrationLoader.OpenCalibrationFile(windowIndex, "", False)

@@ -20,7 +20,7 @@ Module CursorManager
         ResetEnableOptions(False)
         Dim index As Integer = Calibration.Utilities.CalibrationUtilities.SCO_indice_primo_device_disponibile_per_connessione()
         If index < 0 OrElse Not AppState2.CalibrationEditorModule.IsOnline Then Exit Sub
-        Dim permissions() As Byte = Nothing
+        Dim permissions(31) As Byte
         If Not AppState.CalibrationGlobals.Calibrations(index).ECTCommObj.SCO_LeggiAutorizzazioni(permissions, forceRead) Then Exit Sub
         If permissions Is Nothing OrElse permissions.Length < 3 Then Exit Sub
         DiordinaryCalibLoadingAllowed = permissions(0) <> 0
