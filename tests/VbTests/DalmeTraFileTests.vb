@@ -54,4 +54,23 @@ Public Class DalmeTraFileTests
         Assert.Equal(New Byte() {5, 5}, File.ReadAllBytes("OUT.BIN").Skip(14).ToArray())
         Assert.Equal({}, Opening("OUT.BIN", opened))
     End Sub
+    <Fact>
+    Public Sub TheStandInsPermissionKeyAllowsNoEcuPage()
+        ' A window on line, its client connected to the ECU stand-in as the line's start connects it.
+        With AppState.CalibrationGlobals.Calibrations(2)
+            Assert.True(.ECTCommObj.SCO_InitComunicazione("tests"))
+            .FormLoaded = True
+            .BasicCalibrationInfo.TabelType = 1
+        End With
+        AppState2.CalibrationEditorModule.IsOnline = True
+        Try
+            ' The table switch reads the key (from the ECU, not the copy read at connection) before an ECU page is read.
+            FeatureAccess.CursorManager.abilita_bottoni_per_marcia_calib(True)
+            Assert.False(FeatureAccess.CursorManager.DiordinaryCalibLoadingAllowed)
+        Finally
+            AppState2.CalibrationEditorModule.IsOnline = False
+            AppState.CalibrationGlobals.Calibrations(2).FormLoaded = False
+            AppState.CalibrationGlobals.Calibrations(2).ECTCommObj.SCO_ChiudiServerComunicazione()
+        End Try
+    End Sub
 End Class
