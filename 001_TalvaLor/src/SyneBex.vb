@@ -187,14 +187,15 @@ Public Class SyneBex
         PORTA_SERIALE = 102
         PC_BLOCCATO = 103
         SOFTDOG = 104
-        ' Reasons of the permission-key reading that the calibration editor reports.
-        COMUNICAZIONE_OK = 1
-        INDECISO = 110
+        ' The calibration editor's names of the same reasons (its messages 1400-1404 are the ASAP3 server's for
+        ' NESSUNA, COMUNICAZIONE, SERVER, CHECKSUM_ERRATA and DLL).
+        COMUNICAZIONE_OK = NESSUNA
+        INDECISO = CAUSA_INDETERMINATA
         CANCELLATO_DAUTENTE = 111
-        NESSUNA_USB_KEY = 112
-        USB_KEY_NON_LEGGIBILE = 113
-        AUTORIZZAZIONE_INVALIDA = 114
-        ERRORE_AUTORIZZAZIONE = 115
+        NESSUNA_USB_KEY = COMUNICAZIONE
+        USB_KEY_NON_LEGGIBILE = SERVER
+        AUTORIZZAZIONE_INVALIDA = CHECKSUM_ERRATA
+        ERRORE_AUTORIZZAZIONE = DLL
     End Enum
 
     ''' <summary>

@@ -67,6 +67,8 @@ Public Class DalmeTraFileTests
             ' The table switch reads the key (from the ECU, not the copy read at connection) before an ECU page is read.
             FeatureAccess.CursorManager.abilita_bottoni_per_marcia_calib(True)
             Assert.False(FeatureAccess.CursorManager.DiordinaryCalibLoadingAllowed)
+            ' Read, granting nothing: the reason the editor reports with its refusal (message 1400).
+            Assert.Equal(TalvaLor.SyneBex.RAGIONE_FALLIMENTO.COMUNICAZIONE_OK, AppState.CalibrationGlobals.Calibrations(2).ECTCommObj.RisultatoLetturaAutorizzazioni_RagioneFallimento)
         Finally
             AppState2.CalibrationEditorModule.IsOnline = False
             AppState.CalibrationGlobals.Calibrations(2).FormLoaded = False

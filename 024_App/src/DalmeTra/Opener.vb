@@ -71,6 +71,8 @@ Public Class Opener
             .Device_selezionato_fullPathDeviceName = .CalibECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(deviceIndexes(deviceList.SelectedIndex))
             If fromEcu.Checked Then
                 .BasicCalibrationInfo.TabelType = 1
+                ' The window's line, as the line's start opens it for each window on an ECU page.
+                Calibration.Utilities.CalibrationUtilities.InitializeCommunication(windowIndex, False)
                 CalibrationFiles.CalibrationLoader.LoadDeviceCalibrationTable(windowIndex, CInt(tableNumber.Value))
                 ' The page is read as the workspace reads one: the table switch asks the line's permission key first.
                 opened = CalibrationFiles.CalibrationLoader.SwitchCalibrationTable(windowIndex, CInt(tableNumber.Value), App.Calibration.CalibrationGridHelper.GetEditableCalibrationCount(windowIndex, .Requested_Calibration_Type, deviceIndexes(deviceList.SelectedIndex)), .nome_descrittore, True)
