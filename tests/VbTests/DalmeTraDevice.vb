@@ -6,8 +6,8 @@ Imports Xunit
 Public Module DalmeTraDevice
     ''' <summary>The template's device with one 16-byte calibration table, selected in the window: a K1
     ''' constant at its start, then a 2 x 3 map of bytes (its 3 and 2 breakpoints, then its values), and
-    ''' with checksum a 16-bit XOR checksum in its last two bytes; square: a 3 x 3 map in an 18-byte table.</summary>
-    Public Sub UseCalibrationDevice(Optional ByVal checksum As Boolean = False, Optional ByVal square As Boolean = False)
+    ''' with checksum a 16-bit XOR checksum in its last two bytes; square: a 3 x 3 map in an 18-byte table; elf: the device of an ELF file.</summary>
+    Public Sub UseCalibrationDevice(Optional ByVal checksum As Boolean = False, Optional ByVal square As Boolean = False, Optional ByVal elf As Boolean = False)
         Dim device As New DataSet
         device.ReadXml(Path.Combine("Templates", "template.XML"))
         device.Tables("CalibrationScalings").Rows(0)("Type") = 1
@@ -27,6 +27,11 @@ Public Module DalmeTraDevice
         AddRow(device, "CalibrationTypes", "ID=MAIN", "Category=1", "Address=0x1000")
         ' The microchip LSB first (the template's row, or a new one).
         If device.Tables.Contains("Microchip") AndAlso device.Tables("Microchip").Rows.Count > 0 Then device.Tables("Microchip").Rows(0)("MC_LSBMSB") = True Else AddRow(device, "Microchip", "MC_LSBMSB=true")
+        ' An ELF device whose calibrations the device manager has validated.
+        If elf Then
+            device.Tables("ELFData").Rows(0)("ELFName") = "ENGINE.ELF"
+            device.Tables("ValidationResult").Rows(0)("CalibrationsValidationResult") = True
+        End If
         ' The other kinds of calibration object, none of them in this table.
         For Each kind As String In {"CalibrationLimits", "CalibrationCurves", "CalibrationSharedAxes", "CalibrationCuboids"}
             If Not device.Tables.Contains(kind) Then device.Tables.Add(kind)
@@ -35,7 +40,7 @@ Public Module DalmeTraDevice
         Directory.CreateDirectory(Path.Combine("DEVICE", "ENGINE.DEV"))
         device.WriteXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
         ' Devices are read through a cache keyed on the file's time to the second: each kind its own.
-        File.SetLastWriteTime(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), New Date(2026, 1, 1).AddSeconds(If(checksum, 1, If(square, 2, 0))))
+        File.SetLastWriteTime(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), New Date(2026, 1, 1).AddSeconds(If(checksum, 1, If(square, 2, If(elf, 3, 0)))))
         CalibrationEditor.ApplicationModule.SharedData.LoadDeviceList(Nothing, Nothing, CalibrationEditor.ApplicationModule.CurrentAlterDevice, "TEST", False, False, False)
         ' As the window's opening leaves them: type 1 (main calibration), no notes, no table yet.
         For window As Integer = 0 To 1

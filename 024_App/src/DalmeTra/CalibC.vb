@@ -303,8 +303,25 @@ Partial Public Class CalibC
             dialog.Filter = extension & " file (*." & extension & ")|*." & extension
             dialog.Title = Localization.LanguageStrings.GetText("OPEN_XCALIBRATION_TITLE", "STANDARD_OPEN")
             If dialog.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
-            CalibrationFiles.CalibrationLoader.ApplyCalibrationFromXml(myWindowIndex, dialog.FileName, CType(keyField, KeyFieldEnum))
+            ImportValues(keyField, kind, dialog.FileName)
         End Using
+    End Sub
+
+    ''' <summary>The values of a CDFX file (kind "|CDFX|", read as File open reads one, the table kept) or of an ECSX file into this window's calibration, shown again in the grid.</summary>
+    Public Sub ImportValues(ByVal keyField As Integer, ByVal kind As String, ByVal fileName As String)
+        If kind = "|CDFX|" Then
+            With AppState.CalibrationGlobals.Calibrations(myWindowIndex)
+                Dim device As New DataSet
+                Dim flags(3) As Boolean, encrypted, pp As Boolean, checksumHigh, checksumLow As Byte
+                Dim counts(4) As Integer
+                If Not .CalibECTDevicesXMLClassObj.MyReadXML_device_MACRO(AppForms.AppRoot.MainForms.MainWindow, CalibrationEditor.ApplicationModule.RemoteDeviceManagement, CalibrationEditor.ApplicationModule.CurrentAlterDevice, device, .Device_selezionato_fullPathDeviceName, flags(0), 0, flags(1), flags(2), checksumHigh, checksumLow, Not CalibrationEditor.ApplicationModule.IsDirty, encrypted, pp, False) Then Exit Sub
+                If Not .ReadCdfx(AppState2.CalibrationEditorModule.IsOnline, CalibrationEditor.ApplicationModule.IsDirty, AppForms.AppRoot.MainForms.MainWindow, tutti.Text, myWindowIndex, device, fileName, False, CType(keyField, KeyFieldEnum), counts(0), counts(1), counts(2), counts(3), counts(4)) Then Exit Sub
+            End With
+            AppState.CalibrationGlobals.SetTableModified(myWindowIndex, True)
+        Else
+            CalibrationFiles.CalibrationLoader.ApplyCalibrationFromXml(myWindowIndex, fileName, CType(keyField, KeyFieldEnum))
+        End If
+        ElencoGruppiEOggettiTreeDEV_SelectionChanged_Code()
     End Sub
 #End Region
 

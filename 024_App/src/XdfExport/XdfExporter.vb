@@ -18,14 +18,13 @@ Module XdfExporter
         Return table
     End Function
 
-    ''' <summary>The object's values (scaled, in the row's format), in table order.</summary>
-    Private Function ObjectValues(ByVal calIndex As Integer, ByVal item As OggettoDescrittoreClass) As List(Of String)
+    ''' <summary>The object's elements first to last (scaled by its row row, in that row's format), in table order.</summary>
+    Private Function ObjectValues(ByVal calIndex As Integer, ByVal item As OggettoDescrittoreClass, ByVal first As Integer, ByVal last As Integer, ByVal row As Integer) As List(Of String)
         Dim values As New List(Of String)
         Dim size As Integer = Math.Max(1, CInt(item.BytesSingolaVar))
-        Dim count As Integer = Math.Max(1, CInt(item.lunghezza_in_bytes.QByte) \ size)
-        Dim row As Integer = Math.Min(2, UBound(item.riga))
+        row = Math.Min(row, UBound(item.riga))
         With Calibrations(calIndex).BasicCalibrationInfo
-            For v As Integer = 0 To count - 1
+            For v As Integer = first To last
                 Dim raw As ULong = 0
                 App.Calibration.CalibrationGridHelper.ReadPackedValue(calIndex, item, CInt(item.byte_inizio.QByte) + v * size, .Devicename, .IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), raw, False)
                 values.Add(StringModule.FORMATTA_VALORE(item.riga(row).Scaling.Bintoing_X(raw, item.BytesSingolaVar, item.Signed), item.riga(row).Format).Replace(",", "."))
@@ -57,16 +56,18 @@ Module XdfExporter
                 Dim names() As Object = {item.FactoryName, item.DisplayIdentifierOggetto(LanguageId + 1), item.ASAPName}
                 Dim row As Integer = Math.Min(2, UBound(item.riga))
                 Dim unit As String = StringModule.StringaNonNull(item.riga(row).Unita)
-                Dim values As List(Of String) = ObjectValues(calIndex, item)
                 If item.Bp1Count <= 1 AndAlso item.Bp2Count <= 1 Then
-                    valuesTable.Rows.Add(names(0), names(1), names(2), unit, values(0))
+                    valuesTable.Rows.Add(names(0), names(1), names(2), unit, ObjectValues(calIndex, item, 0, 0, 2)(0))
                     Continue For
                 End If
+                ' An array's breakpoints (X, then Z for a map) and values (Y) as the table holds
+                ' them and the CDFX import reads them back; an axis not stored is numbered 1, 2, ...
+                Dim t0, t1, x0, x1, y0, y1, z0, z1 As Integer
+                .AreeDiMemoriaPerXYZ(item, t0, t1, x0, x1, y0, y1, z0, z1)
+                Dim values As List(Of String) = ObjectValues(calIndex, item, y0, y1, 2)
+                Dim bp1 As List(Of String) = If(x0 >= 0, ObjectValues(calIndex, item, x0, x1, 3), Enumerable.Range(1, item.Bp1Count).Select(Function(i) CStr(i)).ToList())
+                Dim bp2 As List(Of String) = If(z0 >= 0, ObjectValues(calIndex, item, z0, z1, 4), Enumerable.Range(1, Math.Max(1, item.Bp2Count)).Select(Function(i) CStr(i)).ToList())
                 arrayIndex += 1
-                Dim bp1 As New List(Of String)
-                For i As Integer = 1 To item.Bp1Count
-                    bp1.Add(CStr(i))
-                Next
                 topRows.Rows.Add(arrayIndex, String.Join(";", bp1))
                 If item.Bp2Count <= 1 Then
                     curves.Rows.Add(names(0), names(1), names(2), unit, "", "", CStr(item.Bp1Count), arrayIndex)
@@ -74,7 +75,7 @@ Module XdfExporter
                 Else
                     maps.Rows.Add(names(0), names(1), names(2), unit, "", "", "", "", CStr(item.Bp1Count), arrayIndex)
                     For r As Integer = 0 To item.Bp2Count - 1
-                        dataRows.Rows.Add(arrayIndex, r, CStr(r + 1), String.Join(";", values.Skip(r * item.Bp1Count).Take(item.Bp1Count)))
+                        dataRows.Rows.Add(arrayIndex, r, bp2(r), String.Join(";", values.Skip(r * item.Bp1Count).Take(item.Bp1Count)))
                     Next
                 End If
             Next

@@ -1,0 +1,41 @@
+Imports System.IO
+Imports Xunit
+
+' The calibration editor's (024) other formats: Intel HEX out, and CDF-X out and imported back.
+<Collection("DalmeTra")>
+Public Class DalmeTraFormatTests
+
+    Public Sub New(ByVal start As DalmeTraStart)
+    End Sub
+
+    Private Shared Sub Save(ByVal file As String)
+        Dim cancelled As Boolean
+        Assert.Equal({}, DalmeTraDevice.Answered(Sub() App.Calibration.CalibrationGridHelper.SaveCalibrationTableToFile(0, Path.GetFullPath(file), False, cancelled)))
+    End Sub
+
+    <Fact>
+    Public Sub AnElfDevicesCalibrationSavesAsIntelHex()
+        DalmeTraDevice.UseCalibrationDevice(checksum:=True, elf:=True)
+        File.WriteAllText("MAP.TAB", "1 2 3 4 5 6 7 8 9 10 11 12 2 14 0 0" & vbCrLf)
+        DalmeTraDevice.Opened("MAP.TAB")
+        Save("OUT.HEX")
+        ' One data record of the 16 bytes at 0x1000, then the end record.
+        Assert.Equal({":101000000102030405060708090A0B0C020E000082", ":00000001FF"}, File.ReadAllLines("OUT.HEX"))
+    End Sub
+
+    <Fact>
+    Public Sub ACdfxSavedChangedAndImportedChangesTheValues()
+        DalmeTraDevice.UseCalibrationDevice()
+        File.WriteAllText("MAP.TAB", "1 2 3 4 5 6 7 8 9 10 11 12 13 14 15 16" & vbCrLf)
+        DalmeTraDevice.Opened("MAP.TAB")
+        Save("OUT.CDFX")
+        ' K1 (0x0201 = 513) becomes 1000, the map's first breakpoint 3 becomes 30 and its last value 13 becomes 99.
+        Dim text As String = File.ReadAllText("OUT.CDFX")
+        Assert.Contains("<V>513</V>", text)
+        Dim changed As String = text.Replace("<V>513</V>", "<V>1000</V>").Replace("<V>3</V>", "<V>30</V>").Replace("<V>13</V>", "<V>99</V>")
+        File.WriteAllText("IN.CDFX", changed)
+        AppState.CalibrationGlobals.CalibrationMenus(0).ImportValues(TalvaLor.Calibration.KeyFieldEnum.FactoryName, "|CDFX|", Path.GetFullPath("IN.CDFX"))
+        Dim table As Byte() = AppState.CalibrationGlobals.Calibrations(0).Tabella_array_0based
+        Assert.Equal(New Byte() {&HE8, 3, 30, 4, 5, 6, 7, 8, 9, 10, 11, 12, 99}, table.Take(13).ToArray())
+    End Sub
+End Class
