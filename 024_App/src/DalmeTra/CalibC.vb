@@ -325,6 +325,29 @@ Partial Public Class CalibC
     End Sub
 #End Region
 
+#Region "File open and save"
+    ''' <summary>Open: a calibration file of the window's device into the window, a changed calibration offered for saving first.</summary>
+    Private Sub loadfromfilemenu2_Click(ByVal sender As Object, ByVal e As EventArgs) Handles loadfromfilemenu2.Click
+        Dim cancelled As Boolean
+        CalibrationGridHelper.AskSaveModifiedCalibration(myWindowIndex, 0, cancelled, False)
+        If cancelled Then Exit Sub
+        AppState.CalibrationGlobals.Calibrations(myWindowIndex).BasicCalibrationInfo.TabelType = 0
+        CalibrationFiles.CalibrationLoader.OpenCalibrationFile(myWindowIndex, "", False)
+    End Sub
+
+    ''' <summary>Save: back to the calibration's file in its format (a new one through Save as), as the question on closing saves it.</summary>
+    Private Sub Savetofilemenu2_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Savetofilemenu2.Click
+        Dim done As Boolean
+        With AppState.CalibrationGlobals.Calibrations(myWindowIndex)
+            If .NewToBeSaved OrElse .file_tabella = "" Then
+                CalibrationGridHelper.SaveCalibrationFile(AppForms.AppRoot.MainForms.MainWindow, myWindowIndex, False, done)
+            Else
+                CalibrationGridHelper.SaveCalibrationTableToFile(myWindowIndex, .file_tabella, False, done)
+            End If
+        End With
+    End Sub
+#End Region
+
 #Region "Events of the 3D chart and the map"
     ''' <summary>Vertical 3D alignment: saved as Editor_3DChart_Alignment Vertical = "1".</summary>
     Private Sub ButtonALV_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonALV.Click
