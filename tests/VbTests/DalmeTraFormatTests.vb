@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-' The calibration editor's (024) other formats: Intel HEX out, and CDF-X out and imported back.
+' The calibration editor's (024) other formats: Intel HEX out, and CDF-X and ECSX out and imported back.
 <Collection("DalmeTra")>
 Public Class DalmeTraFormatTests
 
@@ -37,5 +37,20 @@ Public Class DalmeTraFormatTests
         AppState.CalibrationGlobals.CalibrationMenus(0).ImportValues(TalvaLor.Calibration.KeyFieldEnum.FactoryName, "|CDFX|", Path.GetFullPath("IN.CDFX"))
         Dim table As Byte() = AppState.CalibrationGlobals.Calibrations(0).Tabella_array_0based
         Assert.Equal(New Byte() {&HE8, 3, 30, 4, 5, 6, 7, 8, 9, 10, 11, 12, 99}, table.Take(13).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub AnEcsxExportedChangedAndImportedChangesTheValues()
+        DalmeTraDevice.UseCalibrationDevice()
+        File.WriteAllText("MAP.TAB", "1 2 3 4 5 6 7 8 9 10 11 12 13 14 15 16" & vbCrLf)
+        DalmeTraDevice.Opened("MAP.TAB")
+        ' The print form's XML export (no XSLT template here).
+        ReportOutput.PrintModule.ExportXml(0, Path.GetFullPath("OUT.ECSX"), "", False, False, True, False, True, True, True, False, {"", "", ""}, -1, Nothing, False, False)
+        Dim text As String = File.ReadAllText("OUT.ECSX")
+        Assert.Contains("<Values>11;12;13</Values>", text)
+        ' The map's last value 13 becomes 99 and its first breakpoint 3 becomes 1.
+        File.WriteAllText("IN.ECSX", text.Replace("<Values>11;12;13</Values>", "<Values>11;12;99</Values>").Replace("<Values>3;4;5</Values>", "<Values>1;4;5</Values>"))
+        AppState.CalibrationGlobals.CalibrationMenus(0).ImportValues(TalvaLor.Calibration.KeyFieldEnum.FactoryName, "|ECSX|", Path.GetFullPath("IN.ECSX"))
+        Assert.Equal(New Byte() {1, 4, 5, 6, 7, 8, 9, 10, 11, 12, 99}, AppState.CalibrationGlobals.Calibrations(0).Tabella_array_0based.Skip(2).Take(11).ToArray())
     End Sub
 End Class

@@ -109,21 +109,13 @@ Module PrintModule
     End Sub
 
     ''' <summary>
-    ''' The report as XML (one Line element per line, the fields chosen marked as attributes), and
-    ''' transformed by the XSLT template into its own file beside it.
+    ''' The calibration's values as the XML data file (.ECSX, the tables the ECSX import reads back),
+    ''' and transformed by the XSLT template into its own file beside it.
     ''' </summary>
     Public Sub ExportXml(ByVal calIndex As Integer, ByVal xmlFile As String, ByVal xsltFile As String, ByVal withDescription As Boolean, ByVal withDisplayId As Boolean, ByVal withFactoryName As Boolean,
                          ByVal exportLimits As Boolean, ByVal exportValues As Boolean, ByVal exportCurves As Boolean, ByVal exportMaps As Boolean, ByVal sortedByVariable As Boolean,
                          ByVal filters() As String, ByVal groupIndex As Integer, ByVal target As DataSet, ByVal silent As Boolean, ByVal append As Boolean)
-        Dim failed As Boolean
-        BuildPrintLines(calIndex, failed)
-        Dim ds As New DataSet("Report")
-        Dim table As DataTable = ds.Tables.Add("Line")
-        table.Columns.Add("Text", GetType(String))
-        For i As Integer = 1 To UBound(PrintLines)
-            table.Rows.Add(PrintLines(i))
-        Next
-        ds.WriteXml(xmlFile)
+        XdfExport.XdfExporter.WriteXdf(calIndex, xmlFile, "", exportValues, exportLimits, sortedByVariable, exportCurves, exportMaps, True, True, False, target, groupIndex, Nothing, silent, False)
         If IO.File.Exists(xsltFile) Then
             Dim transform As New System.Xml.Xsl.XslCompiledTransform()
             transform.Load(xsltFile)

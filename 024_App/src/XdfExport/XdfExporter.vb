@@ -44,7 +44,7 @@ Module XdfExporter
         Dim valuesTable As DataTable = NewTable(ds, "CalibrationValues", "FactoryName", "VarName", "ASAPName", "Var_Unit", "Var_Value")
         NewTable(ds, "CalibrationSharedAxes", "FactoryName", "VarName", "ASAPName", "BreakPoint1_Unit", "BreakPoint1_Count", "ArrayIndex")
         Dim curves As DataTable = NewTable(ds, "CalibrationCurves", "FactoryName", "VarName", "ASAPName", "Var_Unit", "BreakPoint1_FactoryName", "BreakPoint1_Unit", "BreakPoint1_Count", "ArrayIndex")
-        Dim maps As DataTable = NewTable(ds, "CalibrationMaps", "FactoryName", "VarName", "ASAPName", "Var_Unit", "BreakPoint1_FactoryName", "BreakPoint1_Unit", "BreakPoint2_FactoryName", "BreakPoint2_Unit", "BreakPoint1_Count", "ArrayIndex")
+        Dim maps As DataTable = NewTable(ds, "CalibrationMaps", "FactoryName", "VarName", "ASAPName", "Var_Unit", "BreakPoint1_FactoryName", "BreakPoint1_Unit", "BreakPoint2_FactoryName", "BreakPoint2_Unit", "BreakPoint1_Count", "BreakPoint2_Count", "ArrayIndex")
         Dim topRows As DataTable = NewTable(ds, "CalibrationArrayTopRow", "ArrayIndex", "Values")
         Dim dataRows As DataTable = NewTable(ds, "CalibrationArrayDataRow", "ArrayIndex", "Index", "RowHeader", "Values")
         Dim arrayIndex As Integer = 0
@@ -73,7 +73,7 @@ Module XdfExporter
                     curves.Rows.Add(names(0), names(1), names(2), unit, "", "", CStr(item.Bp1Count), arrayIndex)
                     dataRows.Rows.Add(arrayIndex, 0, "", String.Join(";", values.Take(item.Bp1Count)))
                 Else
-                    maps.Rows.Add(names(0), names(1), names(2), unit, "", "", "", "", CStr(item.Bp1Count), arrayIndex)
+                    maps.Rows.Add(names(0), names(1), names(2), unit, "", "", "", "", CStr(item.Bp1Count), CStr(item.Bp2Count), arrayIndex)
                     For r As Integer = 0 To item.Bp2Count - 1
                         dataRows.Rows.Add(arrayIndex, r, bp2(r), String.Join(";", values.Skip(r * item.Bp1Count).Take(item.Bp1Count)))
                     Next
