@@ -307,7 +307,7 @@ Partial Public Class CalibC
         End Using
     End Sub
 
-    ''' <summary>The values of a CDFX file (kind "|CDFX|", read as File open reads one, the table kept) or of an ECSX file into this window's calibration, shown again in the grid.</summary>
+    ''' <summary>The values of a CDFX file (kind "|CDFX|", read as File open reads one, the table kept) or of an ECSX file into this window's calibration, shown again in the tree and the grid.</summary>
     Public Sub ImportValues(ByVal keyField As Integer, ByVal kind As String, ByVal fileName As String)
         If kind = "|CDFX|" Then
             With AppState.CalibrationGlobals.Calibrations(myWindowIndex)
@@ -321,6 +321,10 @@ Partial Public Class CalibC
         Else
             CalibrationFiles.CalibrationLoader.ApplyCalibrationFromXml(myWindowIndex, fileName, CType(keyField, KeyFieldEnum))
         End If
+        ' The tree's values (as it shows them when built) and the grid.
+        For objectIndex As Integer = 1 To AppState.CalibrationGlobals.Calibrations(myWindowIndex).num_oggetti
+            CalibrationGridHelper.UpdateGroupCells(myWindowIndex, objectIndex, "cvalue", CalibrationGridHelper.GetObjectTypeLabel(myWindowIndex, objectIndex))
+        Next
         ElencoGruppiEOggettiTreeDEV_SelectionChanged_Code()
     End Sub
 #End Region
