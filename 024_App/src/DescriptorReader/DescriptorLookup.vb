@@ -66,9 +66,10 @@ Module DescriptorLookup
                 Return ObjectIndex
             End Get
         End Property
+        ''' <summary>The node's group (the print form's group of the node selected).</summary>
         Public ReadOnly Property DeviceID As Integer
             Get
-                Return ObjectIndex
+                Return GroupIndex
             End Get
         End Property
         Public ReadOnly Property IND_GRUPPO As Integer
