@@ -53,4 +53,25 @@ Public Class DalmeTraFormatTests
         AppState.CalibrationGlobals.CalibrationMenus(0).ImportValues(TalvaLor.Calibration.KeyFieldEnum.FactoryName, "|ECSX|", Path.GetFullPath("IN.ECSX"))
         Assert.Equal(New Byte() {1, 4, 5, 6, 7, 8, 9, 10, 11, 12, 99}, AppState.CalibrationGlobals.Calibrations(0).Tabella_array_0based.Skip(2).Take(11).ToArray())
     End Sub
+
+    <Fact>
+    Public Sub ThePrintFormOffersTheGroupOfTheMapSelected()
+        DalmeTraDevice.UseCalibrationDevice()
+        File.WriteAllText("MAP.TAB", "1 2 3 4 5 6 7 8 9 10 11 12 13 14 15 16" & vbCrLf)
+        DalmeTraDevice.Opened("MAP.TAB")
+        Dim tree As DevComponents.AdvTree.AdvTree = AppState.CalibrationGlobals.CalibrationMenus(0).ElencoGruppiEOggettiTreeDEV
+        Dim all As New List(Of DevComponents.AdvTree.Node)
+        Dim walk As Action(Of DevComponents.AdvTree.NodeCollection) = Sub(nodes)
+                                                                        For Each node As DevComponents.AdvTree.Node In nodes
+                                                                            all.Add(node)
+                                                                            walk(node.Nodes)
+                                                                        Next
+                                                                    End Sub
+        walk(tree.Nodes)
+        tree.SelectedNode = all.Last(Function(n) n.Cells.Count > 0 AndAlso n.Cells(0).Text.StartsWith("M1"))
+        Using form As New PrintSetup.PrintSetupForm
+            form.LoadGroups(0)
+            Assert.Equal("Group", form.gruppi.Text)
+        End Using
+    End Sub
 End Class
