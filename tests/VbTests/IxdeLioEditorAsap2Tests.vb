@@ -22,6 +22,13 @@ Public Class IxdeLioEditorAsap2Tests
         Return target.GetType().GetProperty(name, Flags).GetValue(target)
     End Function
 
+    ''' <summary>Runs work on the window's thread: a dialog left open there fails the test instead of stopping the run.</summary>
+    Private Shared Sub OnWindow(ByVal window As Form, ByVal work As Action)
+        Dim pending As IAsyncResult = window.BeginInvoke(work)
+        Assert.True(pending.AsyncWaitHandle.WaitOne(60000))
+        window.EndInvoke(pending)
+    End Sub
+
     <Fact>
     Public Sub TheExportWindowWritesTheDevicesA2l()
         Assert.Equal(0, data.Run("/CREATE PUMP 6"))
@@ -57,23 +64,23 @@ Public Class IxdeLioEditorAsap2Tests
         Dim window As Form = Application.OpenForms.Cast(Of Form)().First(Function(f) f.GetType().Name = "frmDeviceEditor")
 
         Dim export As Form = Nothing
-        window.Invoke(Sub()
-                          Dim mode As Type = editor.GetType("IxdeLio.AppSettings+ExportMode")
-                          export = CType(Activator.CreateInstance(editor.GetType("Asap2Export.ExportForm"), Flags, Nothing, {[Enum].Parse(mode, "Export")}, Nothing), Form)
-                          export.Show(window)
-                          CType(Member(export, "LABEL_SETTINGSFILE_NAME"), TextBox).Text = Path.Combine(data.DataDir, "Templates", "a2lgen.ini")
-                          CType(Member(export, "LABEL_OUTPPUTNAME"), TextBox).Text = a2l
-                      End Sub)
+        OnWindow(window, Sub()
+                             Dim mode As Type = editor.GetType("IxdeLio.AppSettings+ExportMode")
+                             export = CType(Activator.CreateInstance(editor.GetType("Asap2Export.ExportForm"), Flags, Nothing, {[Enum].Parse(mode, "Export")}, Nothing), Form)
+                             export.Show(window)
+                             CType(Member(export, "LABEL_SETTINGSFILE_NAME"), TextBox).Text = Path.Combine(data.DataDir, "Templates", "a2lgen.ini")
+                             CType(Member(export, "LABEL_OUTPPUTNAME"), TextBox).Text = a2l
+                         End Sub)
         ' The window is enabled a second after its load; what the editor's load left unsaved is saved first.
         Thread.Sleep(2500)
-        window.Invoke(Sub()
-                          Dim save As Button = CType(Member(export, "COMMAND_save"), Button)
-                          If save.Enabled Then save.PerformClick()
-                          Dim exportButton As Button = CType(Member(export, "COMMAND_Export"), Button)
-                          Assert.True(exportButton.Enabled)
-                          exportButton.PerformClick()
-                          export.Close()
-                      End Sub)
+        OnWindow(window, Sub()
+                             Dim save As Button = CType(Member(export, "COMMAND_save"), Button)
+                             If save.Enabled Then save.PerformClick()
+                             Dim exportButton As Button = CType(Member(export, "COMMAND_Export"), Button)
+                             Assert.True(exportButton.Enabled)
+                             exportButton.PerformClick()
+                             export.Close()
+                         End Sub)
 
         Dim text As String = File.ReadAllText(a2l)
         Assert.Contains("/begin MEASUREMENT pump_speed", text)
@@ -83,7 +90,7 @@ Public Class IxdeLioEditorAsap2Tests
         kept.ReadXml(Path.Combine(data.DataDir, "DEVICE", "Devices.xml"))
         Assert.Equal(a2l, CStr(kept.Tables("Devices").Rows(index)("a2lOutputFileName")))
         ' The window let go without its closing question: the editor's start then ends.
-        window.Invoke(Sub() window.Dispose())
+        OnWindow(window, Sub() window.Dispose())
         Assert.True(start.Join(30000))
     End Sub
 End Class
