@@ -124,12 +124,6 @@ Partial Public Class ChannelsControl
 
                                     End Select
 
-                            End Select
-
-
-                        Case PROPERTYCONTROL_ITEMTYPE.COMBOBOX
-
-                            Select Case itm.Name
 
                                 Case "SelDataType"
 

@@ -171,6 +171,7 @@ Partial Public Class ChannelsControl
     ''' <summary>The grid and the navigator shown on the device's Channels table.</summary>
     Public Sub RiempiDataGridCanali()
         CollegaNavigatore(ChannelsNavigator, "Channels")
+        ChannelsNavigator.Enabled = ChannelsNavigator.BindingSource IsNot Nothing
         If CHANNELS_ALL.DataSource IsNot ChannelsNavigator.BindingSource Then CHANNELS_ALL.DataSource = ChannelsNavigator.BindingSource
     End Sub
 
