@@ -12,9 +12,12 @@ Module EditorPages
     Private ArrayPanels(3) As ArrayContainerControl
     Private MemoryPanel As Memory_Control
 
+    ''' <remarks>The panel is known before its constructor runs, so the panel's own calls of its getter there reach it.</remarks>
     Private Function Placed(Of T As {Control, New})(ByRef panel As T, ByVal page As Panel) As T
         If panel Is Nothing Then
-            panel = New T With {.Dock = DockStyle.Fill}
+            panel = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(T)), T)
+            GetType(T).GetConstructor(Type.EmptyTypes).Invoke(panel, Nothing)
+            panel.Dock = DockStyle.Fill
             page.Controls.Add(panel)
         End If
         Return panel

@@ -35,6 +35,12 @@ End Class
 End Namespace
 
 Namespace IxdeLio
+Partial Class GroupsControl
+    Private FormCaricata As Boolean
+End Class
+End Namespace
+
+Namespace IxdeLio
 Partial Class IncrementsControl
     Private Bloccodone_eventi As Boolean
     Private FreezeFormeChannels As Boolean

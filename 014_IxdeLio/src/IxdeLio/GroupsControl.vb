@@ -38,6 +38,7 @@ Public Class GroupsControl
         Groups_Navigator_EliminaInutilizzati.Text = GetLangItem(frmDeviceEditor.Name, "BUTTON_COMMON_DELETE_UNUSED", Nothing)
 
         ImpostaNavigator(GroupsNavigator)
+        FormCaricata = True
     End Sub
 
     ''' <summary>
@@ -46,7 +47,7 @@ Public Class GroupsControl
     ''' </summary>
     Private Sub Groups_Navigator_text_TextChanged(sender As Object, e As EventArgs) Handles Groups_Navigator_text.TextChanged
 
-        If Not StartupModule.ApplicationReady Then Exit Sub
+        If Not StartupModule.ApplicationReady OrElse Not FormCaricata Then Exit Sub
 
         Call Aggiorna_ListaOggettiCollegatiAQuestoGruppo()
         Call Aggiorna_ListaOggettiCollegatiANessunGruppo()

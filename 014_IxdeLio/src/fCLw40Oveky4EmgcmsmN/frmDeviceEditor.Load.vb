@@ -30,7 +30,10 @@ Partial Friend Class frmDeviceEditor
         SetTitle(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice)
     End Sub
 
+    ''' <summary>The panels placed in their pages (each fills itself from the device when its page is first shown), the general page shown.</summary>
     Private Sub Carica_Dati_finali()
+        GetScalingsControl() : GetIncrementsControl() : GetGroupsControl() : GetFormulasControl() : GetCalibrationValuesControl()
+        GetCalibrationSharedAxesControl() : GetCalibrationCurvesControl() : GetCalibrationMapsControl() : GetCalibrationCuboidsControl()
         MainTabs.SelectedIndex = 0
     End Sub
 
@@ -345,7 +348,8 @@ Partial Friend Class frmDeviceEditor
     End Sub
 
     Private Sub ResetVirtualChannelsData()
-        If GetVirtualChannelsControl() IsNot Nothing Then GetVirtualChannelsControl().VIRTUALCHANNELS_ALL.DataSource = Nothing
+        ' Without a VirtualChannels table the load took its page away: no panel is made for it.
+        If TabPageVirtualChannels.Parent IsNot Nothing Then GetVirtualChannelsControl().VIRTUALCHANNELS_ALL.DataSource = Nothing
     End Sub
 
     Private Sub ResetValuesData()
