@@ -283,7 +283,7 @@ Partial Public Class Values_Control
         End If
     End Sub
 
-    Private Sub Values_Control_Load(ByVal e As Object, ByVal m As System.EventArgs)
+    Private Sub Values_Control_Load(ByVal e As Object, ByVal m As System.EventArgs) Handles MyBase.Load
         cerca.ToolTipText = GetLangItem("frmDeviceEditor", "TXT35", Nothing)
         frmBackTo_BlindUp_Load = False
 

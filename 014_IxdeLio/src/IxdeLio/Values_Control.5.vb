@@ -122,7 +122,7 @@ Partial Public Class Values_Control
         Return False
     End Function
 
-    Private Sub Values_Control_VisibleChanged(sender As Object, e As EventArgs)
+    Private Sub Values_Control_VisibleChanged(sender As Object, e As EventArgs) Handles Me.VisibleChanged
         If Visible Then
             If CommonPeparazioneAx Then GrigliaNonOrdinata(False)
             AbilitaDisabilita_Elementi_DaFiltroRecord()

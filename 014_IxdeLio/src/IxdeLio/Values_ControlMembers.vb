@@ -258,8 +258,10 @@ Partial Public Class Values_Control
         Next
     End Sub
 
-    ''' <summary>The panel on its first record when it loads.</summary>
+    ''' <summary>The panel on the device's values (navigator and grid), on its first record, when it loads.</summary>
     Private Sub InizializzaEditor()
+        CollegaNavigatore(Values_Navigator, "CalibrationValues")
+        If VALUES_ALL.DataSource IsNot Values_Navigator.BindingSource Then VALUES_ALL.DataSource = Values_Navigator.BindingSource
         CambiaRecordSecco()
     End Sub
 

@@ -1,0 +1,121 @@
+Imports System.IO
+Imports System.Reflection
+Imports DorroLio
+Imports Xunit
+
+' The device editor's window (IxdeLio2.exe) in this process, opened on a device as its start opens it: a
+' channel and a scaling added through the panels' own buttons and dialogs, Save, and the device file read back.
+' IxdeLio2.exe holds the same linked classes as IxdeLio.exe (which this project references), so it is reached
+' by reflection.
+Public Class IxdeLioEditorSaveTests
+    Implements IClassFixture(Of IxdeLioData)
+
+    Private Const AnyMember As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
+    Private Shared ReadOnly Root As String = Path.GetFullPath(Path.Combine(System.AppContext.BaseDirectory, "..", "..", ".."))
+    Private ReadOnly data As IxdeLioData
+    Private editor As Assembly
+
+    Public Sub New(ByVal data As IxdeLioData)
+        Me.data = data
+    End Sub
+
+    ''' <summary>Member name (field or property) of target, an object or, for the editor's modules, their type name.</summary>
+    Private Function Member(ByVal target As Object, ByVal name As String) As Object
+        Dim owner As Type = If(TypeOf target Is String, editor.GetType(CStr(target)), target.GetType())
+        Dim instance As Object = If(TypeOf target Is String, Nothing, target)
+        Dim field As FieldInfo = owner.GetField(name, AnyMember)
+        If field IsNot Nothing Then Return field.GetValue(instance)
+        Return owner.GetProperty(name, AnyMember).GetValue(instance)
+    End Function
+
+    Private Sub SetMember(ByVal moduleName As String, ByVal name As String, ByVal value As Object)
+        editor.GetType(moduleName).GetField(name, AnyMember).SetValue(Nothing, value)
+    End Sub
+
+    Private Function CallModule(ByVal moduleName As String, ByVal name As String, ParamArray args() As Object) As Object
+        Return editor.GetType(moduleName).GetMethod(name, AnyMember).Invoke(Nothing, args)
+    End Function
+
+    ''' <summary>Once a visible form of type typeName is open, act on it (from the window loop its dialog runs).</summary>
+    Private Shared Sub OnDialog(ByVal typeName As String, ByVal act As Action(Of Object))
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                       If f.GetType().Name = typeName AndAlso f.Visible Then
+                                           timer.Stop()
+                                           act(f)
+                                           Exit For
+                                       End If
+                                   Next
+                               End Sub
+        timer.Start()
+    End Sub
+
+    <Fact>
+    Public Sub AChannelAndAScalingAddedInTheWindowAreInTheDeviceFileAfterSave()
+        Assert.Equal(0, data.Run("/CREATE INJECTOR 6"))
+        editor = Assembly.LoadFrom(Path.Combine(Root, "Bin", "IxdeLio2.exe"))
+        ' The editor's start (EditorStart) up to its window, the device list's server object in this process.
+        Dim vars As Object = Member("IxdeLio.Generico", "SharedVars")
+        SetMember("IxdeLio.Generico", "ApplicationLevelSettingsObj", New CalneZa.ECTGPSettings(Environment.SpecialFolder.ApplicationData, "IxdeLio"))
+        vars.MyRemotableDatabaseManagementInterfaceObj = New RemoteDeviceManagementTypeLib.RemoteDeviceManagementTypeLibClass()
+        vars.ECTDevicesXMLClassObj = New EvmeLor()
+        Dim menu As New DataSet, common As New DataSet
+        CalneZa.EvneZa.CaricaFileMenu("IxdeLio", menu)
+        CalneZa.EvneZa.CaricaFileMenu("MelsaVik", common)
+        vars.ApplicationMenu = menu
+        vars.CommonMenu = common
+        CallModule("IxdeLio.Generico", "IndividuaLingua", -1)
+        CallModule("IxdeLio.Generico", "Setta_user")
+        CallModule("IxdeLio.Generico", "SetLanguagesArray")
+        vars.ECTDevicesXMLClassObj.LoadDeviceListDataTableFromFileAndAddMultiDevice(vars.MyRemotableDatabaseManagementInterfaceObj, Nothing, vars.MyAlterParameter, "IxdeLio2", True, False, True)
+        Dim index As Integer = vars.ECTDevicesXMLClassObj.GetDevice_MainIndex("INJECTOR")
+        Dim device As Object = Activator.CreateInstance(editor.GetType("DorroLio.ECTDevice"), vars, False, index)
+        Assert.True(CBool(device.Loaded))
+        SetMember("IxdeLio.Generico", "extern_shared_IndiceDevice", index)
+        SetMember("IxdeLio.DeviceModule", "DeviceDataSet", device.DeviceDataSet)
+        SetMember("IxdeLio.DeviceModule", "DeviceFileName", device.DeviceFileName)
+        Dim forms As Object = Member("My.MyProject", "Forms")
+        Dim window As Form = CType(Member(forms, "frmDeviceEditor"), Form)
+        window.Show()
+        Application.DoEvents()
+
+        ' Channels: Add asks how many (1); the new channel's name, address, type and scaling typed in its grid row.
+        Dim channels As Object = CallModule("IxdeLio.EditorPages", "GetChannelsControl")
+        MainMenuStart.AnswerNextDialog("1")
+        CType(Member(channels, "ChannelsNavigator_AddNewItem"), ToolStripItem).PerformClick()
+        Dim row As DataGridViewRow = CType(Member(channels, "CHANNELS_ALL"), DataGridView).Rows(0)
+        row.Cells("FactoryName").Value = "RPM"
+        row.Cells("Address").Value = "4096"
+        row.Cells("Type").Value = 2
+        row.Cells("Channel_ScalingID").Value = "RPM_SCALE"
+
+        ' Scalings: Add opens FrmScalingEdit, where y = (0.25 x + 0) / (0 x + 1) is typed and confirmed; then its name is asked.
+        Dim scalings As Object = CallModule("IxdeLio.EditorPages", "GetScalingsControl")
+        OnDialog("FrmScalingEdit", Sub(edit As Object)
+                                       ' Each field typed and Enter pressed (its KeyDown writes it into the scaling).
+                                       For Each field As String() In {({"SCALING_G1", "0.25"}), ({"SCALING_G2", "0"}), ({"SCALING_O2", "1"})}
+                                           Dim box As TextBox = CType(Member(edit, field(0)), TextBox)
+                                           box.Text = field(1)
+                                           edit.GetType().GetMethod(field(0) & "_KeyDown", AnyMember).Invoke(edit, {box, New KeyEventArgs(Keys.Enter)})
+                                       Next
+                                       MainMenuStart.AnswerNextDialog("RPM_SCALE")
+                                       CType(Member(edit, "_cmd_0"), Button).PerformClick()
+                                   End Sub)
+        CType(Member(scalings, "Scalings_Navigator_Aggiungi"), ToolStripItem).PerformClick()
+
+        ' Save writes the device through the device list; the editor then ends with 10 (the list reloads it).
+        CType(Member(window, "salvaToolStripMenuItem"), ToolStripItem).PerformClick()
+        Assert.Equal(10, CInt(Member("IxdeLio.DeviceModule", "EditorExitCode")))
+        window.Close()
+
+        Dim saved As New DataSet
+        saved.ReadXml(data.DeviceFile("INJECTOR"), XmlReadMode.InferSchema)
+        Dim channel As DataRow = saved.Tables("Channels").Select("FactoryName = 'RPM'").Single()
+        Assert.Equal("4096", channel("Address"))
+        Assert.Equal("2", channel("Type"))
+        Assert.Equal("RPM_SCALE", channel("Channel_ScalingID"))
+        Dim scaling As DataRow = saved.Tables("CalibrationScalings").Select("ID = 'RPM_SCALE'").Single()
+        Assert.Equal({"0.25", "0", "0", "1"}, {scaling("G1"), scaling("O1"), scaling("G2"), scaling("O2")})
+    End Sub
+End Class
