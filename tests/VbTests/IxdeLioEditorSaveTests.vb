@@ -51,11 +51,9 @@ Public Class IxdeLioEditorSaveTests
         timer.Start()
     End Sub
 
-    <Fact>
-    Public Sub AChannelAndAScalingAddedInTheWindowAreInTheDeviceFileAfterSave()
-        Assert.Equal(0, data.Run("/CREATE INJECTOR 6"))
+    ''' <summary>The editor's start (EditorStart) up to its window on device name, the device list's server object in this process.</summary>
+    Private Function OpenWindow(ByVal name As String) As Form
         editor = Assembly.LoadFrom(Path.Combine(Root, "Bin", "IxdeLio2.exe"))
-        ' The editor's start (EditorStart) up to its window, the device list's server object in this process.
         Dim vars As Object = Member("IxdeLio.Generico", "SharedVars")
         SetMember("IxdeLio.Generico", "ApplicationLevelSettingsObj", New CalneZa.ECTGPSettings(Environment.SpecialFolder.ApplicationData, "IxdeLio"))
         vars.MyRemotableDatabaseManagementInterfaceObj = New RemoteDeviceManagementTypeLib.RemoteDeviceManagementTypeLibClass()
@@ -69,16 +67,27 @@ Public Class IxdeLioEditorSaveTests
         CallModule("IxdeLio.Generico", "Setta_user")
         CallModule("IxdeLio.Generico", "SetLanguagesArray")
         vars.ECTDevicesXMLClassObj.LoadDeviceListDataTableFromFileAndAddMultiDevice(vars.MyRemotableDatabaseManagementInterfaceObj, Nothing, vars.MyAlterParameter, "IxdeLio2", True, False, True)
-        Dim index As Integer = vars.ECTDevicesXMLClassObj.GetDevice_MainIndex("INJECTOR")
+        Dim index As Integer = vars.ECTDevicesXMLClassObj.GetDevice_MainIndex(name)
         Dim device As Object = Activator.CreateInstance(editor.GetType("DorroLio.ECTDevice"), vars, False, index)
         Assert.True(CBool(device.Loaded))
         SetMember("IxdeLio.Generico", "extern_shared_IndiceDevice", index)
         SetMember("IxdeLio.DeviceModule", "DeviceDataSet", device.DeviceDataSet)
         SetMember("IxdeLio.DeviceModule", "DeviceFileName", device.DeviceFileName)
+        ' A window made anew gets its panels anew (the editor's pages keep one of each, placed in the window of before).
+        For Each field As FieldInfo In editor.GetType("IxdeLio.EditorPages").GetFields(BindingFlags.NonPublic Or BindingFlags.Static)
+            field.SetValue(Nothing, If(field.FieldType.IsArray, Array.CreateInstance(field.FieldType.GetElementType(), 4), Nothing))
+        Next
         Dim forms As Object = Member("My.MyProject", "Forms")
         Dim window As Form = CType(Member(forms, "frmDeviceEditor"), Form)
         window.Show()
         Application.DoEvents()
+        Return window
+    End Function
+
+    <Fact>
+    Public Sub AChannelAndAScalingAddedInTheWindowAreInTheDeviceFileAfterSave()
+        Assert.Equal(0, data.Run("/CREATE INJECTOR 6"))
+        Dim window As Form = OpenWindow("INJECTOR")
 
         ' Channels: Add asks how many (1); the new channel's name, address, type and scaling typed in its grid row.
         Dim channels As Object = CallModule("IxdeLio.EditorPages", "GetChannelsControl")
@@ -117,5 +126,27 @@ Public Class IxdeLioEditorSaveTests
         Assert.Equal("RPM_SCALE", channel("Channel_ScalingID"))
         Dim scaling As DataRow = saved.Tables("CalibrationScalings").Select("ID = 'RPM_SCALE'").Single()
         Assert.Equal({"0.25", "0", "0", "1"}, {scaling("G1"), scaling("O1"), scaling("G2"), scaling("O2")})
+    End Sub
+
+    <Fact>
+    Public Sub ADataLoggerAddedByTheSpecialFunctionsGetsItsPageAndIsSaved()
+        Assert.Equal(0, data.Run("/CREATE LOGGER 4"))
+        Dim window As Form = OpenWindow("LOGGER")
+        ' Expert mode, special tables: the data logger's switch offers the templates (the first, ECT_dataloggertemplate, chosen).
+        CType(Member(window, "ExpertMode"), ToolStripItem).PerformClick()
+        OnDialog("FrmSpecialFunctions", Sub(functions As Object)
+                                            OnDialog("FrmListaStringhePlain", Sub(list As Object) CType(Member(list, "OK"), Button).PerformClick())
+                                            functions.GetType().GetMethod("DataloggerPictureBox_Click", AnyMember).Invoke(functions, {Nothing, EventArgs.Empty})
+                                            functions.Close()
+                                        End Sub)
+        CType(Member(window, "SpeTabManToolStripMenuItem"), ToolStripItem).PerformClick()
+        Dim page As TabPage = CType(Member(window, "CustomTabPage1"), TabPage)
+        Assert.Contains(page, CType(Member(window, "MainTabs"), TabControl).TabPages.Cast(Of TabPage))
+        Assert.Equal("DataLoggerControl", page.Controls(0).GetType().Name)
+        CType(Member(window, "salvaToolStripMenuItem"), ToolStripItem).PerformClick()
+        window.Close()
+        Dim saved As New DataSet
+        saved.ReadXml(data.DeviceFile("LOGGER"), XmlReadMode.InferSchema)
+        Assert.Equal(1, saved.Tables("TabDatalogger").Rows.Count)
     End Sub
 End Class

@@ -57,7 +57,12 @@ End Namespace
 Namespace IxdeLio
 Partial Class Memory_Control
     Private ServerOnClient As Boolean
-    Private AbilitazioniInFunzioneDiExpertMode As Boolean
+    ''' <summary>The memory map is edited in the window's expert mode.</summary>
+    Private ReadOnly Property AbilitazioniInFunzioneDiExpertMode As Boolean
+        Get
+            Return frmDeviceEditor.ExpertModeActive
+        End Get
+    End Property
     Private DuranteInizializzazione As Boolean
     Private MMReadyToWork As Boolean
     Private TxRx_Mode As Boolean

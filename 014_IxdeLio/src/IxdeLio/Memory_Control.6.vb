@@ -215,7 +215,7 @@ Partial Public Class Memory_Control
         End If
     End Sub
 
-    Private Sub Memory_Control_VisibleChanged(ByVal e As Object, ByVal m As System.EventArgs)
+    Private Sub Memory_Control_VisibleChanged(ByVal e As Object, ByVal m As System.EventArgs) Handles Me.VisibleChanged
         If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If
@@ -231,7 +231,8 @@ Partial Public Class Memory_Control
         End If
     End Sub
 
-    Private Sub Memory_Control_Load(ByVal e As Object, ByVal m As System.EventArgs)
+    Private Sub Memory_Control_Load(ByVal e As Object, ByVal m As System.EventArgs) Handles MyBase.Load
+        CollegaNavigatore(MemoryMapNavigator, "MemoryMap")
         If Not StartupModule.ApplicationReady Then
             Exit Sub
         End If

@@ -34,7 +34,22 @@ Partial Friend Class frmDeviceEditor
     Private Sub Carica_Dati_finali()
         GetScalingsControl() : GetIncrementsControl() : GetGroupsControl() : GetFormulasControl() : GetCalibrationValuesControl()
         GetCalibrationSharedAxesControl() : GetCalibrationCurvesControl() : GetCalibrationMapsControl() : GetCalibrationCuboidsControl()
+        GestionePaginaDatalogger()
         MainTabs.SelectedIndex = 0
+    End Sub
+
+    ''' <summary>The data logger's page (CustomTabPage1, its panel DataLoggerControl) shown while the device has a data logger (TabDatalogger, which the special functions add and remove).</summary>
+    Friend Sub GestionePaginaDatalogger()
+        If DeviceDataSet.Tables.Contains("TabDatalogger") = (CustomTabPage1 IsNot Nothing) Then Exit Sub
+        If CustomTabPage1 Is Nothing Then
+            CustomTabPage1 = New TabPage(GetLangItem(Name, "TAB_DATALOGGER", Nothing))
+            CustomTabPage1.Controls.Add(New IxdeLio.DataLoggerControl With {.Dock = DockStyle.Fill})
+            MainTabs.TabPages.Add(CustomTabPage1)
+        Else
+            MainTabs.TabPages.Remove(CustomTabPage1)
+            CustomTabPage1.Dispose()
+            CustomTabPage1 = Nothing
+        End If
     End Sub
 
     ''' <summary>The virtual channels' page is shown when the device has a VirtualChannels table (the channels' grid is filled by the load).</summary>

@@ -47,8 +47,9 @@ Module u7m9xa00ThIPqItsxYvl
         pannello.ARRAY_ALL.DataSource = pannello.MyNavigator.BindingSource
     End Sub
 
-    ''' <summary>The window's pages drawn again.</summary>
+    ''' <summary>The window's pages drawn again, the data logger's among them while the device has one.</summary>
     Public Sub qEA0QXFTqKd()
+        frmDeviceEditor.GestionePaginaDatalogger()
         frmDeviceEditor.MainTabs.Refresh()
     End Sub
 
