@@ -33,7 +33,10 @@ Partial Friend Class frmDeviceEditor
     ''' <summary>The panels placed in their pages (each fills itself from the device when its page is first shown), the general page shown.</summary>
     Private Sub Carica_Dati_finali()
         GetScalingsControl() : GetIncrementsControl() : GetGroupsControl() : GetFormulasControl() : GetCalibrationValuesControl()
-        GetCalibrationSharedAxesControl() : GetCalibrationCurvesControl() : GetCalibrationMapsControl() : GetCalibrationCuboidsControl()
+        For Each pannello As IxdeLio.ArrayContainerControl In {GetCalibrationSharedAxesControl(), GetCalibrationCurvesControl(), GetCalibrationMapsControl(), GetCalibrationCuboidsControl()}
+            u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(pannello, DeviceDataSet.Tables(pannello.NomeTabella))
+            pannello.Visible = True
+        Next
         GestionePaginaDatalogger()
         MainTabs.SelectedIndex = 0
     End Sub
