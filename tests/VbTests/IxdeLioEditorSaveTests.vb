@@ -129,6 +129,24 @@ Public Class IxdeLioEditorSaveTests
     End Sub
 
     <Fact>
+    Public Sub AValueAddedInTheValuesPanelIsShownOnItsBarAndSaved()
+        Assert.Equal(0, data.Run("/CREATE SENSOR 3"))
+        Dim window As Form = OpenWindow("SENSOR")
+        CType(Member(window, "MainTabs"), TabControl).SelectedTab = CType(Member(window, "TabPageCalibrations"), TabPage)
+        CType(Member(window, "TabCalibrationsObjects"), TabControl).SelectedTab = CType(Member(window, "TabPageCalibrationValues"), TabPage)
+        Application.DoEvents()
+        Dim values As Object = CallModule("IxdeLio.EditorPages", "GetCalibrationValuesControl")
+        CType(Member(values, "Values_Pulsante_Aggiungi"), ToolStripItem).PerformClick()
+        ' The new value's limits are shown on its bar (items 21 and 26, labels).
+        Assert.Equal("0", Member(values, "ValuesBar").GetItemvalue(21))
+        CType(Member(window, "salvaToolStripMenuItem"), ToolStripItem).PerformClick()
+        window.Close()
+        Dim saved As New DataSet
+        saved.ReadXml(data.DeviceFile("SENSOR"), XmlReadMode.InferSchema)
+        Assert.Equal(1, saved.Tables("CalibrationValues").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub ADataLoggerAddedByTheSpecialFunctionsGetsItsPageAndIsSaved()
         Assert.Equal(0, data.Run("/CREATE LOGGER 4"))
         Dim window As Form = OpenWindow("LOGGER")

@@ -90,7 +90,7 @@ Partial Public Class ChannelsControl
 
                     Select Case itm.PropertyItemType
 
-                        Case PROPERTYCONTROL_ITEMTYPE.COMBOBOX
+                        Case PROPERTYCONTROL_ITEMTYPE.CUSTOM
                             Select Case itm.Name
 
                                 Case "Notes"
@@ -124,6 +124,12 @@ Partial Public Class ChannelsControl
 
                                     End Select
 
+                            End Select
+
+
+                        Case PROPERTYCONTROL_ITEMTYPE.COMBOBOX
+
+                            Select Case itm.Name
 
                                 Case "SelDataType"
 

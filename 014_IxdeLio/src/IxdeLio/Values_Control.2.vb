@@ -46,7 +46,7 @@ Partial Public Class Values_Control
         If StartupModule.ApplicationReady Then
             If propertyItem.Name <> "" And propertyItem.Enabled Then
                 Select Case propertyItem.PropertyItemType
-                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.COMBOBOX
+                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.CUSTOM
                         Select Case propertyItem.Name
                             Case ("Notes")
                                 Dim NewValue As String = CType(eventValue, String)
