@@ -369,8 +369,8 @@ Partial Public Module ECTCalibrationMethods
               Oggetti(ncont).FloatValue = True
             End If
 
-            Oggetti(ncont).riga(3).ParaDes1 = jrow.Item("Var_MinEdit")
-            Oggetti(ncont).riga(3).ParaDes2 = jrow.Item("Var_MaxEdit")
+            Oggetti(ncont).riga(2).MinEdit = jrow.Item("Var_MinEdit")
+            Oggetti(ncont).riga(2).MaxEdit = jrow.Item("Var_MaxEdit")
 
           Else
             ' When no scale is found, the item is copied to OggettiErrati and ncont steps back.
@@ -394,8 +394,8 @@ Partial Public Module ECTCalibrationMethods
             Oggetti(ncont).lunghezza_in_bytes.QByte = jrow.Item("NByte")
             Oggetti(ncont).lunghezza_in_bytes.QBit = jrow.Item("NBit")
 
-            Oggetti(ncont).riga(3).ParaDes1 = jrow.Item("Var_MinEdit")
-            Oggetti(ncont).riga(3).ParaDes2 = jrow.Item("Var_MaxEdit")
+            Oggetti(ncont).riga(2).MinEdit = jrow.Item("Var_MinEdit")
+            Oggetti(ncont).riga(2).MaxEdit = jrow.Item("Var_MaxEdit")
 
           Else
             contErrati = contErrati + 1

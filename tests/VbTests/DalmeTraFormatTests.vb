@@ -48,10 +48,10 @@ Public Class DalmeTraFormatTests
         ReportOutput.PrintModule.ExportXml(0, Path.GetFullPath("OUT.ECSX"), "", False, False, True, False, True, True, True, False, {"", "", ""}, -1, Nothing, False, False)
         Dim text As String = File.ReadAllText("OUT.ECSX")
         Assert.Contains("<Values>11;12;13</Values>", text)
-        ' The map's last value 13 becomes 99 and its first breakpoint 3 becomes 1.
-        File.WriteAllText("IN.ECSX", text.Replace("<Values>11;12;13</Values>", "<Values>11;12;99</Values>").Replace("<Values>3;4;5</Values>", "<Values>1;4;5</Values>"))
+        ' The map's last value 13 becomes 99, its first breakpoint 3 becomes 1, and K1 (513) 1000, within its edit range.
+        File.WriteAllText("IN.ECSX", text.Replace("<Values>11;12;13</Values>", "<Values>11;12;99</Values>").Replace("<Values>3;4;5</Values>", "<Values>1;4;5</Values>").Replace("<Var_Value>513</Var_Value>", "<Var_Value>1000</Var_Value>"))
         AppState.CalibrationGlobals.CalibrationMenus(0).ImportValues(TalvaLor.Calibration.KeyFieldEnum.FactoryName, "|ECSX|", Path.GetFullPath("IN.ECSX"))
-        Assert.Equal(New Byte() {1, 4, 5, 6, 7, 8, 9, 10, 11, 12, 99}, AppState.CalibrationGlobals.Calibrations(0).Tabella_array_0based.Skip(2).Take(11).ToArray())
+        Assert.Equal(New Byte() {&HE8, 3, 1, 4, 5, 6, 7, 8, 9, 10, 11, 12, 99}, AppState.CalibrationGlobals.Calibrations(0).Tabella_array_0based.Take(13).ToArray())
     End Sub
 
     <Fact>

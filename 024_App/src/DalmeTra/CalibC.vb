@@ -350,6 +350,22 @@ Partial Public Class CalibC
             End If
         End With
     End Sub
+
+    ''' <summary>Reload: the window's calibration again from its file (or ECU page), as the workspace opens an entry into a window, a changed one offered for saving first.</summary>
+    Private Sub Reloadmenu_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Reloadmenu.Click
+        Dim cancelled As Boolean
+        CalibrationGridHelper.AskSaveModifiedCalibration(myWindowIndex, 0, cancelled, False)
+        If cancelled Then Exit Sub
+        With AppState.CalibrationGlobals.Calibrations(myWindowIndex)
+            CalibrationWorkspace.WorkspaceStorage.AddCalibrationEntry(myWindowIndex, .file_tabella, .Device_selezionato_DeviceKey, .device_selezionato_descrizione_IDSymbol, .Requested_Calibration_Type, .BasicCalibrationInfo.TabelType, .nome_descrittore, .BasicCalibrationInfo.Calibration1BasedIndex, .indice_oggetto)
+        End With
+    End Sub
+
+    ''' <summary>Close: the calibration window closes, as the main window closes each on exit.</summary>
+    Private Sub Closemenu2_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Closemenu2.Click
+        CalibrationEditor2.CalibrationFormHelper.HideCalibrationForm(myWindowIndex, False)
+        CalibrationEditor2.CalibrationFormHelper.RefreshAllForms()
+    End Sub
 #End Region
 
 #Region "Events of the 3D chart and the map"
