@@ -3,7 +3,7 @@ Imports AppState.CalibrationGlobals
 Namespace DalmeTra
 ''' <summary>
 ''' The start of a calibration window: the device whose calibration it edits, and whether it is
-''' opened from a file or read from the ECU's calibration page (on line). Cancel closes the window.
+''' opened from a file or read from the ECU's calibration page (on line). Cancel leaves the window empty (File → Open or Close).
 ''' </summary>
 Public Class Opener
     Inherits Form
@@ -83,7 +83,7 @@ Public Class Opener
         End With
     End Sub
 
-    ''' <summary>A window left without a calibration (cancelled or not opened) is closed again.</summary>
+    ''' <summary>A window left without a calibration (cancelled or not opened) stays, its menus set for no calibration.</summary>
     Protected Overrides Sub OnFormClosed(ByVal e As FormClosedEventArgs)
         MyBase.OnFormClosed(e)
         If Not opened Then CalibrationEditor2.CalibrationFormHelper.CloseCalibrationEditor(windowIndex)
