@@ -75,4 +75,24 @@ Public Class DalmeTraFileTests
             AppState.CalibrationGlobals.Calibrations(2).ECTCommObj.SCO_ChiudiServerComunicazione()
         End Try
     End Sub
+    <Fact>
+    Public Sub ReloadOpensTheWindowsCalibrationAgainFromItsFile()
+        DalmeTraDevice.UseCalibrationDevice()
+        File.WriteAllText("MAP.TAB", "1 2 3 4 5 6 7 8 9 10 11 12 13 14 15 16" & vbCrLf)
+        DalmeTraDevice.Opened("MAP.TAB")
+        AppState.CalibrationGlobals.Calibrations(0).Tabella_array_0based(0) = 99
+        AppState.CalibrationGlobals.CalibrationMenus(0).Reloadmenu.PerformClick()
+        Assert.Equal(CByte(1), AppState.CalibrationGlobals.Calibrations(0).Tabella_array_0based(0))
+    End Sub
+
+    <Fact>
+    Public Sub CloseClosesTheCalibrationWindow()
+        Dim window As New DalmeTra.CalibC(3, Nothing)
+        Call New Form().Controls.Add(window)
+        AppState.CalibrationGlobals.CalibrationMenus(3) = window
+        AppState.CalibrationGlobals.Calibrations(3).FormLoaded = True
+        window.Closemenu2.PerformClick()
+        Assert.False(AppState.CalibrationGlobals.Calibrations(3).FormLoaded)
+        Assert.False(window.Visible)
+    End Sub
 End Class
