@@ -90,7 +90,7 @@ Partial Public Class ChannelsControl
 
                     Select Case itm.PropertyItemType
 
-                        Case PROPERTYCONTROL_ITEMTYPE.COMBOBOX
+                        Case PROPERTYCONTROL_ITEMTYPE.CUSTOM
                             Select Case itm.Name
 
                                 Case "Notes"

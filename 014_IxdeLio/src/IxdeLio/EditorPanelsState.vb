@@ -35,6 +35,12 @@ End Class
 End Namespace
 
 Namespace IxdeLio
+Partial Class GroupsControl
+    Private FormCaricata As Boolean
+End Class
+End Namespace
+
+Namespace IxdeLio
 Partial Class IncrementsControl
     Private Bloccodone_eventi As Boolean
     Private FreezeFormeChannels As Boolean
@@ -51,7 +57,12 @@ End Namespace
 Namespace IxdeLio
 Partial Class Memory_Control
     Private ServerOnClient As Boolean
-    Private AbilitazioniInFunzioneDiExpertMode As Boolean
+    ''' <summary>The memory map is edited in the window's expert mode.</summary>
+    Private ReadOnly Property AbilitazioniInFunzioneDiExpertMode As Boolean
+        Get
+            Return frmDeviceEditor.ExpertModeActive
+        End Get
+    End Property
     Private DuranteInizializzazione As Boolean
     Private MMReadyToWork As Boolean
     Private TxRx_Mode As Boolean

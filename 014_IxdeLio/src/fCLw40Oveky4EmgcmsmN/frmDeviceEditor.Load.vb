@@ -30,8 +30,29 @@ Partial Friend Class frmDeviceEditor
         SetTitle(SharedVars.MyRemotableDatabaseManagementInterfaceObj, extern_shared_IndiceDevice)
     End Sub
 
+    ''' <summary>The panels placed in their pages (each fills itself from the device when its page is first shown), the general page shown.</summary>
     Private Sub Carica_Dati_finali()
+        GetScalingsControl() : GetIncrementsControl() : GetGroupsControl() : GetFormulasControl() : GetCalibrationValuesControl()
+        For Each pannello As IxdeLio.ArrayContainerControl In {GetCalibrationSharedAxesControl(), GetCalibrationCurvesControl(), GetCalibrationMapsControl(), GetCalibrationCuboidsControl()}
+            u7m9xa00ThIPqItsxYvl.jPD06xRRjnQ(pannello, DeviceDataSet.Tables(pannello.NomeTabella))
+            pannello.Visible = True
+        Next
+        GestionePaginaDatalogger()
         MainTabs.SelectedIndex = 0
+    End Sub
+
+    ''' <summary>The data logger's page (CustomTabPage1, its panel DataLoggerControl) shown while the device has a data logger (TabDatalogger, which the special functions add and remove).</summary>
+    Friend Sub GestionePaginaDatalogger()
+        If DeviceDataSet.Tables.Contains("TabDatalogger") = (CustomTabPage1 IsNot Nothing) Then Exit Sub
+        If CustomTabPage1 Is Nothing Then
+            CustomTabPage1 = New TabPage(GetLangItem(Name, "TAB_DATALOGGER", Nothing))
+            CustomTabPage1.Controls.Add(New IxdeLio.DataLoggerControl With {.Dock = DockStyle.Fill})
+            MainTabs.TabPages.Add(CustomTabPage1)
+        Else
+            MainTabs.TabPages.Remove(CustomTabPage1)
+            CustomTabPage1.Dispose()
+            CustomTabPage1 = Nothing
+        End If
     End Sub
 
     ''' <summary>The virtual channels' page is shown when the device has a VirtualChannels table (the channels' grid is filled by the load).</summary>
@@ -345,7 +366,8 @@ Partial Friend Class frmDeviceEditor
     End Sub
 
     Private Sub ResetVirtualChannelsData()
-        If GetVirtualChannelsControl() IsNot Nothing Then GetVirtualChannelsControl().VIRTUALCHANNELS_ALL.DataSource = Nothing
+        ' Without a VirtualChannels table the load took its page away: no panel is made for it.
+        If TabPageVirtualChannels.Parent IsNot Nothing Then GetVirtualChannelsControl().VIRTUALCHANNELS_ALL.DataSource = Nothing
     End Sub
 
     Private Sub ResetValuesData()
