@@ -167,6 +167,26 @@ Public Class MelriZaDisplayTests
     End Sub
 
     <Fact>
+    Public Sub NewPageOfTheDisplayListIsSavedAndOpenedBack()
+        ' The display list's New page: an empty page of the profile's folder, open in the editor.
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("TANK")
+        Assert.True(slot >= 0)
+        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, 43, 21, 0))
+        page.HandlePopupCommand("WINEDITOR_POPUP_TEXT")
+        page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
+        Dim file As String = MelriZaCommonModule.FormStates(slot).Databasepath & "\TANK.WDBX"
+
+        ClosePages()
+        MelriZaCommonModule.ControlCache.Clear()
+        MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
+        Dim opened As Integer = CalibrationTools.OpenDeviceWindow(file, True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, "")
+        Assert.True(opened >= 0)
+        Dim text As TalvaLor.CtrlWinClass = Assert.Single(Controls(opened))
+        Assert.Equal({"TEXT", "40", "24"}, {text.CustomTitle, CStr(text.posx), CStr(text.posy)})
+    End Sub
+
+    <Fact>
     Public Sub MissingOrDamagedPageFileOpensNothing()
         Assert.Equal(-1, CalibrationTools.OpenDeviceWindow(".\NONE.WDBX", True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, ""))
         File.WriteAllText("BROKEN.WDBX", "<DataWindow><Main><Top>")

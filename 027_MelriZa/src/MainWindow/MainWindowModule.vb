@@ -37,7 +37,7 @@ Module MainWindowModule
     Public _lastSplitterTop As Integer
     Public _lastSplitterLeft As Integer
     Public _pendingTabName As String
-    Public UpdateTimer As System.Windows.Forms.Timer
+    Public UpdateTimer As New System.Windows.Forms.Timer
     Public UpdateIntervalMs As Integer = PollingModule.GetFastPollPeriod()
     Public IsUpdating As Boolean = False
     Public LastUpdateTime As DateTime

@@ -113,9 +113,57 @@ Module ActiveWindowProvider
         If AppContext.AppContext.MainForm.ActiveMdiChild IsNot Nothing Then AppContext.AppContext.MainForm.ActiveMdiChild.Refresh()
     End Sub
 
-    ''' <summary>A right press on the window-list button lists the open windows in its drop-down.</summary>
+    ''' <summary>A press on the display-list button lists its commands: a new page, or a page opened from its file.</summary>
     Public Sub HandleMouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
-        If e.Button = MouseButtons.Right Then AppContext.AppContext.MainForm.WindowListMenu.ShowDropDown()
+        Dim button As ToolStripItem = AppContext.AppContext.MainForm.DisplayList
+        Dim menu As New ContextMenuStrip()
+        menu.Items.Add(MenuText("MDI_NEWDISPLAY"), Nothing, Sub() AskNewDisplayPage())
+        menu.Items.Add(MenuText("MDI_OPENDISPLAY"), Nothing, Sub() AskOpenDisplayPage())
+        menu.Show(button.Owner, New Point(button.Bounds.Left, button.Bounds.Bottom))
+    End Sub
+
+    Private Function MenuText(ByVal id As String) As String
+        Return CalneZa.EvneZa.GetMenuItem(AppContext.AppContext.LanguageData, "frmMDI", MelriZaCommonModule.OperatorName, id, "", Nothing, False)
+    End Function
+
+    ''' <summary>Asks the new page's name (as save-as does) and opens it.</summary>
+    Private Sub AskNewDisplayPage()
+        Dim cancelled As Boolean
+        Dim name As String = Trim(UCase(CalneZa.MessageBoxHelper.ReadInputValue(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, App.DeviceStatus.CalibrationTools.listOfAvailableFileTypes.displays, New String() {}, "", "", cancelled, False)))
+        If name <> "" And Not cancelled Then NewDisplayPage(name)
+    End Sub
+
+    ''' <summary>
+    ''' A new empty page of the profile's folder (USER\profile.USR\NAME.WIN, where the workspace looks
+    ''' for its pages), open in the editor; saved, it is written there. The window's index, -1 when none.
+    ''' </summary>
+    Public Function NewDisplayPage(ByVal name As String) As Integer
+        If Not CalneZa.FileModule.DisplayContainerNameIsOK(name) Then Return -1
+        Dim slot As Short = App.DeviceStatus.CalibrationTools.AllocateDisplaySlot()
+        MelriZaCommonModule.ControlCache(slot) = New Dictionary(Of Integer, TalvaLor.CtrlWinClass)
+        With MelriZaCommonModule.FormStates(slot)
+            .Databasepath = CalneZa.EvneZa.GET_Directory_Data_ECT("") & "\USER\" & ClientHelpers.ClientUtilityModule.LastDeviceName & ".USR\" & name & ".WIN"
+            .DatabaseName = name
+            .DatabaseExtension = ".WDB"
+            .Sottomodalita_comunicazione = DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY
+            IO.Directory.CreateDirectory(.Databasepath)
+        End With
+        App.DeviceStatus.CalibrationTools.CreateWindowForm(slot, 0, 0, 800, 600, Nothing, "", "", name, True, True)
+        MelriZaCommonModule.ItemControllers(slot).ShowWindow()
+        MelriZaCommonModule.FormStates(slot).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = True
+        Return slot
+    End Function
+
+    ''' <summary>Opens a page chosen from its XML file (.WDBX, .XML); a page database (.WDB) opens only with the program's key, which the efiskN stand-in does not hold.</summary>
+    Private Sub AskOpenDisplayPage()
+        Using dialog As New OpenFileDialog With {.Filter = "*.WDBX;*.XML|*.WDBX;*.XML"}
+            If dialog.ShowDialog(AppContext.AppContext.MainForm) <> DialogResult.OK Then Exit Sub
+            ' The program upper-cases page paths, so a page under the data folder is named from it.
+            Dim file As String = dialog.FileName
+            Dim current As String = IO.Directory.GetCurrentDirectory() & IO.Path.DirectorySeparatorChar
+            If file.StartsWith(current) Then file = "." & IO.Path.DirectorySeparatorChar & file.Substring(current.Length)
+            App.DeviceStatus.CalibrationTools.OpenDeviceWindow(file, True, DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, "")
+        End Using
     End Sub
 
     ''' <summary>0 when the ECU answers again after being off line (the line is on), 1 otherwise.</summary>

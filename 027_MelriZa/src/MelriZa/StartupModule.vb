@@ -31,6 +31,12 @@ Module StartupModule
         ' One free window slot (AllocateDisplaySlot reuses or grows them).
         MelriZaCommonModule.FormStates = {New DisplayFormStateClass()}
         AppContext.AppContext.RunningFromExe = True
+        ' When the main window is first shown: the workspace the main menu handed over
+        ' (Workspace\~Import_Display, deleted at the close) and the fixed area saved at the last close.
+        MelriZaCommonModule.CFG_AUTORESTORE = True
+        MelriZaCommonModule.ValidationPassed = True
+        ' A page is saved with its XML (.WDBX) beside its database.
+        AppContext.AppContext.ExportDataWindowEnabled = True
         Return online
     End Function
 
