@@ -244,6 +244,8 @@ Partial Module CalibrationTools
 
         ' The progress bar is shown only when the window has objects, and its maximum is the
         ' object count.
+        ' The object count as the editor left it (its adds and deletes keep only the control list).
+        If MelriZaCommonModule.ControlCache.ContainsKey(theRTD) Then MelriZaCommonModule.FormStates(theRTD).QuantitaOggettiFinestra = CShort(MelriZaCommonModule.ControlCache(theRTD).Count)
         If (MelriZaCommonModule.FormStates(theRTD).QuantitaOggettiFinestra > 0) Then
 
             AppContext.AppContext.MainForm.pazienza.Value = 0
