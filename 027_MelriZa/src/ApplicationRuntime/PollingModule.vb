@@ -1731,7 +1731,7 @@ Namespace ApplicationRuntime
                     KnobController.IsCommunicating = False
                     KnobController.HandleKnobLinkState()
                     MainWindowModule.SetPotCommandOff()
-                    MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.Exclamation, 97, Nothing)
+                    MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.Exclamation, 97, Nothing)
                 Else
                     KnobController.IsCommunicating = True
                     KnobController.HandleKnobLinkState()
@@ -2155,7 +2155,7 @@ Namespace ApplicationRuntime
                         If Not tableStart.IsOK() Then
                             If Not silent Then
                                 Dim noArgs() As String = New String() {}
-                                MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 32, noArgs)
+                                MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 32, noArgs)
                             End If
                             deviceDataSet.Dispose()
                             Return address

@@ -83,7 +83,7 @@ Module CalibrationLoader
         ' 3 rows it accepts 1 to 3, read as indices 0 to 2 below.
         If (editableRows.Length < selected_table) Then
             Dim messageParameters() As String = {Str(selected_table)}
-            MsgRetValue = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 31, messageParameters)
+            MsgRetValue = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 31, messageParameters)
             Exit Sub
         End If
 
@@ -119,7 +119,7 @@ Module CalibrationLoader
             ' loading stops.
             If Not CalibrationInfoType.IndirizzoAssolutoWwTab1.IsOK Then
                 Dim messageParameters(-1) As String
-                MsgRetValue = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 32, messageParameters)
+                MsgRetValue = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 32, messageParameters)
                 Exit Sub
             End If
             ' The write-word address sits at a fixed offset below the table start; the offset from

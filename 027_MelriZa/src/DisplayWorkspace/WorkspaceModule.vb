@@ -718,7 +718,7 @@ Module WorkspaceModule
                                     Dim ErrorMessages() As String = {sTempDisplayPath}
                                     ' A missing window file is reported with its resolved path,
                                     ' and loading continues with the next row.
-                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
+                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
 
                                 End If
 
@@ -775,7 +775,7 @@ Module WorkspaceModule
                                 Else
 
                                     Dim ErrorMessages() As String = {sTempDisplayPath}
-                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
+                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
 
                                 End If
 
@@ -1091,7 +1091,7 @@ Module WorkspaceModule
                                 Else
 
                                     Dim ErrorMessages() As String = {sTempDisplayPath}
-                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
+                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
 
                                 End If
 
@@ -1159,7 +1159,7 @@ Module WorkspaceModule
                                 Else
 
                                     Dim ErrorMessages() As String = {sTempDisplayPath}
-                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
+                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
 
                                 End If
 
@@ -1230,7 +1230,7 @@ Module WorkspaceModule
                                 Else
 
                                     Dim ErrorMessages() As String = {sTempDisplayPath}
-                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
+                                    MessageBoxHelper.ShowErrorMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, Language_String.Identifier.FILE_NOT_FOUND, ErrorMessages)
 
                                 End If
 

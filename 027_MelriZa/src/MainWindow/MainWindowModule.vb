@@ -1257,7 +1257,7 @@ Module MainWindowModule
         ' Asks again until the name passes TabNameIsOK and no existing tab has that name; an empty
         ' name or a skip ends without adding a tab.
         Do
-            strname = MessageBoxHelper.ReadInputValue(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, 6, dta, "", "", skipflag, False)
+            strname = MessageBoxHelper.ReadInputValue(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, 6, dta, "", "", skipflag, False)
             If strname = "" Or skipflag = True Then
                 Exit Sub
             End If
@@ -1341,7 +1341,7 @@ Module MainWindowModule
         Dim myuctc As UserControlTabContainer = CalibrationTools.FindPageByKey(mySender.Name)
         Dim dta() As String = {}
         Dim skipflag As Boolean
-        Dim strname As String = MessageBoxHelper.ReadInputValue(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, 7, dta, mySender.Name, "", skipflag, False)
+        Dim strname As String = MessageBoxHelper.ReadInputValue(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, 7, dta, mySender.Name, "", skipflag, False)
         If FileModule.TabNameIsOK(strname) And skipflag = False And strname <> "" Then
 
             mySender.Text = strname
@@ -1680,7 +1680,7 @@ Module MainWindowModule
 
             dta = {textdev}
 
-            Call MessageBoxHelper.ShowMessageDialog(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 146, dta)
+            Call MessageBoxHelper.ShowMessageDialog(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 146, dta)
         End If
 
     End Sub

@@ -129,7 +129,7 @@ Module ActiveWindowProvider
     ''' <summary>Asks the new page's name (as save-as does) and opens it.</summary>
     Private Sub AskNewDisplayPage()
         Dim cancelled As Boolean
-        Dim name As String = Trim(UCase(CalneZa.MessageBoxHelper.ReadInputValue(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, App.DeviceStatus.CalibrationTools.listOfAvailableFileTypes.displays, New String() {}, "", "", cancelled, False)))
+        Dim name As String = Trim(UCase(CalneZa.MessageBoxHelper.ReadInputValue(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, App.DeviceStatus.CalibrationTools.listOfAvailableFileTypes.displays, New String() {}, "", "", cancelled, False)))
         If name <> "" And Not cancelled Then NewDisplayPage(name)
     End Sub
 
@@ -148,10 +148,18 @@ Module ActiveWindowProvider
             .Sottomodalita_comunicazione = DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY
             IO.Directory.CreateDirectory(.Databasepath)
         End With
-        App.DeviceStatus.CalibrationTools.CreateWindowForm(slot, 0, 0, 800, 600, Nothing, "", "", name, True, True)
+        App.DeviceStatus.CalibrationTools.CreateWindowForm(slot, 0, 0, 800, 600, Nothing, PageOfNewWindow(), "", name, True, True)
         MelriZaCommonModule.ItemControllers(slot).ShowWindow()
+        ' The page's status bar and the window list, as the opening of a page leaves them.
+        App.DeviceStatus.CalibrationTools.RefreshWindowControls(slot)
+        App.DeviceStatus.CalibrationTools.UpdateWindowMenu()
         MelriZaCommonModule.FormStates(slot).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = True
         Return slot
+    End Function
+
+    ''' <summary>The page tab a window opened from the display list goes on: the tab shown, else the hidden tab of the windows shown on every page (no tab: the fixed area).</summary>
+    Private Function PageOfNewWindow() As String
+        Return If(GetActivePageKey() <> "", GetActivePageKey(), MainWindow.MainWindowModule.EnsureHiddenTab())
     End Function
 
     ''' <summary>Opens a page chosen from its XML file (.WDBX, .XML); a page database (.WDB) opens only with the program's key, which the efiskN stand-in does not hold.</summary>
@@ -162,7 +170,7 @@ Module ActiveWindowProvider
             Dim file As String = dialog.FileName
             Dim current As String = IO.Directory.GetCurrentDirectory() & IO.Path.DirectorySeparatorChar
             If file.StartsWith(current) Then file = "." & IO.Path.DirectorySeparatorChar & file.Substring(current.Length)
-            App.DeviceStatus.CalibrationTools.OpenDeviceWindow(file, True, DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, "")
+            App.DeviceStatus.CalibrationTools.OpenDeviceWindow(file, True, DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, PageOfNewWindow())
         End Using
     End Sub
 

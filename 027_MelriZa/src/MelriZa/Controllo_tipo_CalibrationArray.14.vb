@@ -452,7 +452,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
         ' refreshed and the POST step runs whether or not the write succeeded.
         If Not ok Then
             Dim msg_in As String() = {Str(FormStates(_currentIndex).Base.DD_ByteUpdateDelay)}
-            Dim msg As MsgBoxResult = DialogService.MessageBoxHelper.MsgBoxExtendedBufferedWithoutCheckbox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 34, msg_in)
+            Dim msg As MsgBoxResult = DialogService.MessageBoxHelper.MsgBoxExtendedBufferedWithoutCheckbox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, OperatorName, MsgBoxStyle.OkOnly, 34, msg_in)
         End If
 
         DopoModificaSu_Grid_New()

@@ -1573,13 +1573,13 @@ Partial Public Class frmDeviceChannel
             Dim aDeviceName() As String
             ReDim aDeviceName(-1)
             Dim aResult As Microsoft.VisualBasic.MsgBoxResult
-            aResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 196, aDeviceName)
+            aResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, OperatorName, MsgBoxStyle.OkOnly, 196, aDeviceName)
         End If
         If MachineBitRate > 0 And Not selectedBitRate = MachineBitRate Then
             Dim aDeviceName() As String
             ReDim aDeviceName(-1)
             Dim aResult As Microsoft.VisualBasic.MsgBoxResult
-            aResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 195, aDeviceName)
+            aResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, OperatorName, MsgBoxStyle.OkOnly, 195, aDeviceName)
         End If
 
 
@@ -1660,7 +1660,7 @@ Partial Public Class frmDeviceChannel
         If ListaDevice.SelectedCells.Count > 0 Then
             If ListaDevice.Rows(ListaDevice.SelectedCells.Item(0).RowIndex).Cells.Item("FileName").Style.BackColor = Color.Red Then
                 Dim aResult As Microsoft.VisualBasic.MsgBoxResult
-                aResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 96, strMessage)
+                aResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, OperatorName, MsgBoxStyle.OkOnly, 96, strMessage)
 
 
             End If

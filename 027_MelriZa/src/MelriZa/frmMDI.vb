@@ -76,6 +76,9 @@ Public Class frmMDI
         FixedScreensContainer.Visible = AppContext.AppContext.FixedScreenVisibile
         FixedScreensExpandableSplitter.Visible = AppContext.AppContext.FixedScreenVisibile
 
+        ' Mono takes no input in a window that was disabled when first shown, even once Shown
+        ' enables it; Shown restores the workspace on this thread, so no input comes in meanwhile.
+        Me.Enabled = True
     End Sub
 
 
@@ -594,7 +597,7 @@ Public Class frmMDI
                     If AppContext.AppContext.AlarmManager.AlarmCheckIsRunning Then
                         AppContext.AppContext.MainForm.AlarmCommand.Image = My.Resources.blue_light_hi
                     Else
-                        MessageBoxHelper.ShowMessage(Me, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 600, New String() {})
+                        MessageBoxHelper.ShowMessage(Me, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 600, New String() {})
                     End If
                 End If
             End If

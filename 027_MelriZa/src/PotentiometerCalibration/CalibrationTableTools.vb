@@ -487,7 +487,7 @@ SkipAll:
             'VERIFICA ADDRESS INIZIO ED END AMM X PROCEDERE CON VERIFICA PAROLA
             If editableRows.Length < mapIndex Then
                 messageArgs = New String() {Str(mapIndex)}
-                messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 31, messageArgs)
+                messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 31, messageArgs)
                 Exit Sub
             End If
 
@@ -500,7 +500,7 @@ SkipAll:
             If pot.Parola_richiesta = True Then
                 If wordFlagAddress.IsOK = False Then
                     messageArgs = New String(-1) {}
-                    messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 32, messageArgs)
+                    messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 32, messageArgs)
                     Exit Sub
                 End If
                 ' The word sits at the same distance before the table as the flag does before the
@@ -1175,7 +1175,7 @@ SkipAll:
             If hasEditable = False Then
                 Dim emptyArgs As String()
                 emptyArgs = {}
-                messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 145, emptyArgs)
+                messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 145, emptyArgs)
                 GoTo StoreDone
             End If
         Else
@@ -2195,7 +2195,7 @@ DownloadDone:
             lineIndex = lineIndex + 1
             If lineIndex > lastLine Then
                 Dim messageArgs As String() = {Str(lineIndex)}
-                messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 36, messageArgs)
+                messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 36, messageArgs)
             Else
                 text = lines(lineIndex).Text
                 ' A type-3 line continues the record and is parsed into the next lineNumber. Any
@@ -2298,7 +2298,7 @@ DownloadDone:
     Public Sub ShowCalibrationError(ByVal deviceName As String)
         Dim messageResult As MsgBoxResult
         Dim messageArgs As String() = {deviceName}
-        messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 33, messageArgs)
+        messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 33, messageArgs)
     End Sub
 
     ''' <summary>
@@ -2962,14 +2962,14 @@ Done:
                         If typeRows.Length = 1 Then
                             Dim messageArgs As String() = {control.StoreDescriptorName.Trim, control.CustomTitle.Trim & " (" & control.CustomDescription.Trim & ")", CStr(typeRows(0).Item("ID")).Trim}
                             Dim messageResult As MsgBoxResult
-                            messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 37, messageArgs)
+                            messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 37, messageArgs)
 
                             control.StoreDescriptorName = CType(typeRows(0).Item("ID"), String)
                             MelriZaCommonModule.ItemControllers(windowIndex).Modified = True
                         Else
                             Dim messageArgs As String() = {control.StoreDescriptorName.Trim, control.CustomTitle.Trim & " (" & control.CustomDescription.Trim & ")"}
                             Dim messageResult As MsgBoxResult
-                            messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 38, messageArgs)
+                            messageResult = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 38, messageArgs)
 
                             control.StoreDescriptorName = ""
                             MelriZaCommonModule.ItemControllers(windowIndex).Modified = True

@@ -91,7 +91,7 @@ Partial Friend Class DisplayController
                             KnobController.IsCommunicating = False
                             KnobController.HandleKnobLinkState()
                             MainWindowModule.SetPotCommandOff()
-                            DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.Exclamation, 97, Nothing)
+                            DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.Exclamation, 97, Nothing)
                         End If
                     End If
 

@@ -427,7 +427,7 @@ Partial Friend Class DisplayController
                 End If
             End If
 
-            risultato = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, options, 9, objrepname)
+            risultato = DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, OperatorName, options, 9, objrepname)
             If risultato = MsgBoxResult.Yes Then
                 CalibrationTools.OpenOrSaveDatabase(FormIndex, False, False)
 

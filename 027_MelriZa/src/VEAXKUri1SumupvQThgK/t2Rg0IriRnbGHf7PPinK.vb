@@ -27,7 +27,7 @@ Namespace VEAXKUri1SumupvQThgK
                 MainWindowModule.IsUpdating = False
                 AppContext.AppContext.LockSDI = False
                 PollingModule.WaitForPendingWorker()
-                Dim Ris As MsgBoxResult = MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, 300, New String() {StatusLabel.ToolTipText})
+                Dim Ris As MsgBoxResult = MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, 300, New String() {StatusLabel.ToolTipText})
                 If Ris = MsgBoxResult.Yes Then
                     Dim X = ""
                     Dim Y = 0
@@ -43,14 +43,14 @@ Namespace VEAXKUri1SumupvQThgK
                         ' The lock is released right after the scan, whether it succeeded or not.
                         AppContext.AppContext.Devices(0).ECTCommObj.SCO_Client_UnLockForMe()
                         If Riuscito = False Then
-                            MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.Exclamation, 301, Nothing)
+                            MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.Exclamation, 301, Nothing)
                         Else
                             'Chiedo se effettuare il reset per rendere efficaci subito le modifiche
                             Dim Ris2 As MsgBoxResult
                             If Z1 Then
-                                Ris2 = MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, 302, New String() {X})
+                                Ris2 = MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, 302, New String() {X})
                             Else
-                                Ris2 = MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, 303, New String() {X})
+                                Ris2 = MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, 303, New String() {X})
                             End If
                             If Ris2 = MsgBoxResult.Yes Then
                                 If AppContext.AppContext.DeviceCatalog.ResetMainDevice(AppContext.AppContext.RemoteDeviceManager, Y) Then
@@ -61,7 +61,7 @@ Namespace VEAXKUri1SumupvQThgK
                             End If
                         End If
                     Else
-                        MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.Exclamation, 304, Nothing)
+                        MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.Exclamation, 304, Nothing)
                     End If
                 End If
                 AppContext.AppContext.LockSDI = True
@@ -214,11 +214,11 @@ Namespace VEAXKUri1SumupvQThgK
                         descriptorName = ListaDesCateg(0)("ID")
                         Result = Windows.Forms.DialogResult.OK
                     Else
-                        Dim ris As MsgBoxResult = MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 43, New String() {})
+                        Dim ris As MsgBoxResult = MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 43, New String() {})
                         'Non definito un tipo di dato nel DB Calibration, per la categoria di dati corrente
                     End If
                 Else
-                    Dim ris As MsgBoxResult = MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 43, New String() {})
+                    Dim ris As MsgBoxResult = MessageBoxHelper.MsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 43, New String() {})
                     'Il database Calibrations è inizializzato, su questo dispositivo, senza il necessario set di dati standard
                 End If
 

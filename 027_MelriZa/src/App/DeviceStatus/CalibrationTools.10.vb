@@ -5,7 +5,8 @@ Imports CalneZa.CommonModuleAC
 Namespace App.DeviceStatus
     Partial Module CalibrationTools
 
-        Public currentActivePageNO As Integer
+        ''' <summary>The active page's window index; -1 until a page is active (CloseWindowByIndex passes over it).</summary>
+        Public currentActivePageNO As Integer = -1
 
         Public Function CaptureControlBitmap(ByVal ctrl As Control, ByRef bmp As Bitmap, ByVal maxsize As Integer) As Boolean
 

@@ -111,7 +111,7 @@ Partial Module CalibrationTools
 		If LogService.IsLoggingActive Then
 			If AskBeforeStopping And LogService.GetOptionFlag(0) = 0 Then
 				Dim noArgs As String() = New String() {}
-				If DialogService.MessageBoxHelper.xMsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo, 200, noArgs) = MsgBoxResult.Yes Then
+				If DialogService.MessageBoxHelper.xMsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo, 200, noArgs) = MsgBoxResult.Yes Then
 					LogService.StopLogging()
 				End If
 			End If
@@ -120,7 +120,7 @@ Partial Module CalibrationTools
 		If LogService.IsTracingActive Then
 			If AskBeforeStopping And LogService.GetOptionFlag(1) = 0 Then
 				Dim noArgs As String() = New String() {}
-				If DialogService.MessageBoxHelper.xMsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo, 200, noArgs) = MsgBoxResult.Yes Then
+				If DialogService.MessageBoxHelper.xMsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo, 200, noArgs) = MsgBoxResult.Yes Then
 					LogService.StopTracing()
 				End If
 			End If
@@ -129,7 +129,7 @@ Partial Module CalibrationTools
 		If LogService.IsRecordingActive Then
 			If AskBeforeStopping And LogService.GetOptionFlag(4) = 0 Then
 				Dim noArgs As String() = New String() {}
-				If DialogService.MessageBoxHelper.xMsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo, 202, noArgs) = MsgBoxResult.Yes Then
+				If DialogService.MessageBoxHelper.xMsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo, 202, noArgs) = MsgBoxResult.Yes Then
 					LogService.StopRecording()
 				End If
 			End If
@@ -447,7 +447,7 @@ Partial Module CalibrationTools
 
 				If AppContext.AppContext.DeviceCatalog.DevicesDataSet.Tables("Devices").Rows(iIndicePerElaborarectDevice)("Unsupported") Then
 
-					DialogService.MessageBoxHelper.xMsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 147, New String() {localDeviceNameBase})
+					DialogService.MessageBoxHelper.xMsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 147, New String() {localDeviceNameBase})
 
 					' ensure to be fresh enough to allow a new load action
 					MelriZaCommonModule.FormStates(indexVariableCalibrationDetails).StatoDatiModificati = False
@@ -460,7 +460,7 @@ Partial Module CalibrationTools
 
 				' Unknown device: Yes opens the device selection dialog seeded with this record's
 				' descriptor, index, category and list name; No loads nothing.
-				Dim answer As MsgBoxResult = DialogService.MessageBoxHelper.xMsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo, 18, New String() {localDeviceNameBase})
+				Dim answer As MsgBoxResult = DialogService.MessageBoxHelper.xMsgBox(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo, 18, New String() {localDeviceNameBase})
 
 				If answer = MsgBoxResult.Yes Then
 

@@ -559,7 +559,7 @@ Partial Module CalibrationTools
             Dim unsupportedArgs() As String
             unsupportedArgs = unsupportedDevices.ToArray
 
-            MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 147, unsupportedArgs)
+            MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 147, unsupportedArgs)
 
             MelriZaCommonModule.FormStates(winIndex).StatoDatiModificati = False
             MelriZaCommonModule.FormStates(winIndex).Loaded = False
@@ -736,7 +736,7 @@ Partial Module CalibrationTools
                                             Dim messageArgs() As String
 
                                             messageArgs = {"[" & ctrl.DbMisCompleto_get() & " - EDI ID =" & Trim(CStr(canAddress)) & "]"}
-                                            answer = MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo, 18, messageArgs)
+                                            answer = MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.YesNo, 18, messageArgs)
 
                                             If answer = MsgBoxResult.Yes Then
                                                 ' CurrentConfig is the shared input of

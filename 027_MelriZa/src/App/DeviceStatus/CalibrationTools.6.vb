@@ -74,7 +74,7 @@ Partial Module CalibrationTools
 
                 newFilename = Trim(UCase(MessageBoxHelper.ReadInputValue(AppContext.AppContext.MainForm,
                                                                             AppContext.AppContext.LanguageData,
-                                                                            AppContext.AppContext.LanguageData,
+                                                                            AppContext.AppContext.CommonMenu,
                                                                             MelriZaCommonModule.OperatorName,
                                                                             listOfAvailableFileTypes.displays,
                                                                             New String() {},
@@ -91,7 +91,7 @@ Partial Module CalibrationTools
                 If Not isValidName Then
                     Call MessageBoxHelper.MsgBoxEX(AppContext.AppContext.MainForm,
                                                    AppContext.AppContext.LanguageData,
-                                                   AppContext.AppContext.LanguageData,
+                                                   AppContext.AppContext.CommonMenu,
                                                    MelriZaCommonModule.OperatorName,
                                                    MsgBoxStyle.OkOnly, 21, New String() {})
                 Else
@@ -106,7 +106,7 @@ Partial Module CalibrationTools
                     If Directory.Exists(newDirectory) Then
                         Call MessageBoxHelper.MsgBoxEX(AppContext.AppContext.MainForm,
                                                        AppContext.AppContext.LanguageData,
-                                                       AppContext.AppContext.LanguageData,
+                                                       AppContext.AppContext.CommonMenu,
                                                        MelriZaCommonModule.OperatorName,
                                                        MsgBoxStyle.OkOnly, 17, New String() {})
                     Else
@@ -152,7 +152,7 @@ Partial Module CalibrationTools
 
                 newFilename = Trim(UCase(MessageBoxHelper.ReadInputValue(AppContext.AppContext.MainForm,
                                                                             AppContext.AppContext.LanguageData,
-                                                                            AppContext.AppContext.LanguageData,
+                                                                            AppContext.AppContext.CommonMenu,
                                                                             MelriZaCommonModule.OperatorName,
                                                                             listOfAvailableFileTypes.fileNameOnly,
                                                                             New String() {},
@@ -172,7 +172,7 @@ Partial Module CalibrationTools
             ' No is the default button, and any answer other than Yes abandons the save.
             msgResult = MessageBoxHelper.MsgBoxEX(AppContext.AppContext.MainForm,
                                                   AppContext.AppContext.LanguageData,
-                                                  AppContext.AppContext.LanguageData,
+                                                  AppContext.AppContext.CommonMenu,
                                                   MelriZaCommonModule.OperatorName,
                                                   MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 143, New String() {DBfilename})
 
@@ -196,7 +196,7 @@ Partial Module CalibrationTools
                     ' Only an explicit No stops the overwrite.
                     msgResult1 = MessageBoxHelper.MsgBoxEX(AppContext.AppContext.MainForm,
                                                            AppContext.AppContext.LanguageData,
-                                                           AppContext.AppContext.LanguageData,
+                                                           AppContext.AppContext.CommonMenu,
                                                            MelriZaCommonModule.OperatorName,
                                                            MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 25, New String() {" " & newPath})
 
@@ -222,7 +222,7 @@ Partial Module CalibrationTools
                 If File.Exists(fileName) Then
                     msgResult1 = MessageBoxHelper.MsgBoxEX(AppContext.AppContext.MainForm,
                                                            AppContext.AppContext.LanguageData,
-                                                           AppContext.AppContext.LanguageData,
+                                                           AppContext.AppContext.CommonMenu,
                                                            MelriZaCommonModule.OperatorName,
                                                            MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 25,
                                                            New String() {" " & System.IO.Path.GetFileNameWithoutExtension(fileName)})

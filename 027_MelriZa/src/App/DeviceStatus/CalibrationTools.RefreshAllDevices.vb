@@ -234,7 +234,7 @@ Partial Module CalibrationTools
                                     stringa_da_visualizzare_chk_frm_generic = String.Join(vbCrLf, stringa_segnalazioni_da_chk_frm_generic.ToArray)
                                     Dim myArgs_check_Trend(0) As String
                                     myArgs_check_Trend(0) = stringa_da_visualizzare_chk_frm_generic
-                                    DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 51, myArgs_check_Trend)
+                                    DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 51, myArgs_check_Trend)
                                 End If
 
                                 RefreshWindowControls(j)
@@ -258,11 +258,11 @@ Partial Module CalibrationTools
                                 Select Case MelriZaCommonModule.FormStates(j).CalibrationListType
 
                                     Case 104
-                                        DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 52, myArgs_check_Trend)
+                                        DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 52, myArgs_check_Trend)
                                     Case 105
-                                        DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 53, myArgs_check_Trend)
+                                        DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 53, myArgs_check_Trend)
                                     Case Else
-                                        DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 54, myArgs_check_Trend)
+                                        DialogService.MessageBoxHelper.ShowMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, MelriZaCommonModule.OperatorName, MsgBoxStyle.OkOnly, 54, myArgs_check_Trend)
                                 End Select
 
 

@@ -324,7 +324,7 @@ Partial Module CalibrationTools
                     ' A device marked Unsupported in the catalog shows message 147 and the open is
                     ' aborted.
                     If CType(AppContext.AppContext.DeviceCatalog.DevicesDataSet.Tables("Devices").Rows(index_dev).Item("Unsupported"), Boolean) Then
-                        DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 147, {DeviceName})
+                        DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, OperatorName, MsgBoxStyle.OkOnly, 147, {DeviceName})
                         '
                         ' dispositivo non supportato: si esce
                         '
@@ -335,7 +335,7 @@ Partial Module CalibrationTools
                 Else
                     ' The device is not in the catalog. The user may pick another one; answering
                     ' No aborts the open.
-                    prova = DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.YesNo, 18, {DeviceName})
+                    prova = DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, OperatorName, MsgBoxStyle.YesNo, 18, {DeviceName})
 
                     If prova = MsgBoxResult.Yes Then
 
@@ -394,7 +394,7 @@ Partial Module CalibrationTools
                             ' The multi-device suffix is stripped before checking the file. The
                             ' loop repeats the picker until the chosen device's file exists.
                             If File.Exists(AppContext.AppContext.DeviceCatalog.CleanMultiDeviceSuffix(Win_Device_Location_try)) = False Then
-                                DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 14, {})
+                                DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, OperatorName, MsgBoxStyle.OkOnly, 14, {})
                             End If
                         Loop Until (File.Exists(AppContext.AppContext.DeviceCatalog.CleanMultiDeviceSuffix(Win_Device_Location_try)))
                     Else
@@ -990,13 +990,13 @@ Partial Module CalibrationTools
                 Dim fulltext As String = String.Join(vbCrLf, differences.ToArray())
                 Select Case listaoggetti
                     Case "CalibrationValues"
-                        DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 51, {fulltext})
+                        DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, OperatorName, MsgBoxStyle.OkOnly, 51, {fulltext})
                     Case "CalibrationCurves"
-                        DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 52, {fulltext})
+                        DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, OperatorName, MsgBoxStyle.OkOnly, 52, {fulltext})
                     Case "CalibrationMaps"
-                        DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 53, {fulltext})
+                        DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, OperatorName, MsgBoxStyle.OkOnly, 53, {fulltext})
                     Case Else
-                        DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 54, {fulltext})
+                        DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, OperatorName, MsgBoxStyle.OkOnly, 54, {fulltext})
                 End Select
                 ' Every cached item is marked selected so that DeleteSelectedItems removes all of
                 ' them before FileClose.
@@ -1018,7 +1018,7 @@ Partial Module CalibrationTools
             Else
                 If differences.Count > 0 Then
                     Dim fulltext As String = String.Join(vbCrLf, differences.ToArray())
-                    DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 51, {fulltext})
+                    DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, OperatorName, MsgBoxStyle.OkOnly, 51, {fulltext})
                 End If
             End If
 
@@ -1050,13 +1050,13 @@ Partial Module CalibrationTools
                 If addFailed Then
                     Select Case listaoggetti
                         Case "CalibrationValues"
-                            DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 51, {""})
+                            DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, OperatorName, MsgBoxStyle.OkOnly, 51, {""})
                         Case "CalibrationCurves"
-                            DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 52, {""})
+                            DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, OperatorName, MsgBoxStyle.OkOnly, 52, {""})
                         Case "CalibrationMaps"
-                            DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 53, {""})
+                            DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, OperatorName, MsgBoxStyle.OkOnly, 53, {""})
                         Case Else
-                            DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, MsgBoxStyle.OkOnly, 54, {""})
+                            DialogService.MessageBoxHelper.ShowResourceMessage(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, OperatorName, MsgBoxStyle.OkOnly, 54, {""})
                     End Select
                     If ControlCache.ContainsKey(newFormIndex) Then
                         For Each tmpctrlwin As TalvaLor.CtrlWinClass In ControlCache(newFormIndex).Values

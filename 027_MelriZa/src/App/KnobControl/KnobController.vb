@@ -376,7 +376,7 @@ ErrorHandler:
 
                         Dim noParams() As String = {}
                         ' Opening failed, so the user is told and the link stays down.
-                        Dim risposta As MsgBoxResult = DialogService.MessageBoxHelper.Messaggio(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.LanguageData, OperatorName, vbOKOnly, 13S, noParams)
+                        Dim risposta As MsgBoxResult = DialogService.MessageBoxHelper.Messaggio(AppContext.AppContext.MainForm, AppContext.AppContext.LanguageData, AppContext.AppContext.CommonMenu, OperatorName, vbOKOnly, 13S, noParams)
                         IsConnected = False
                     End If
 
