@@ -22,6 +22,8 @@ Module StartupModule
         AppContext.AppContext.ModalDialogForm = New CalneZa.AboutBox(My.Application.Info)
         AppContext.AppContext.GridFilterService = New TalvaLor.CalibrationModifier(AppContext.AppContext.RemoteDeviceManager, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), ApplicationID)
         AppContext.AppContext.Devices = TalvaLor.EvneZa.GetIps(False)
+        ' The device list of the data folder, as a device change reloads it (RefreshAllDevices); the pages' devices are looked up in it.
+        AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), False, True, False)
         ' The profile (the registry's UserName without its .USR; DEFAULT when none), under which the
         ' settings and the workspace are kept.
         ClientHelpers.ClientUtilityModule.LastDeviceName = CStr(RegistryUtilityModule.GetJalriRiaSettingRegistryValue("UserName", "DEFAULT"))
