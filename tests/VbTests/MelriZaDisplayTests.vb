@@ -71,20 +71,9 @@ Public Class MelriZaDisplayTests
         Next
     End Sub
 
-    ' An empty page in slot 0, its database PAGE.WDB in the test's folder, as the page's opening leaves it.
+    ' An empty page as the display list's New page makes it (slot 0, USER\<profile>.USR\PAGE.WIN).
     Private Function NewPage() As VEAXKUri1SumupvQThgK.DisplayController
-        Dim slot As Short = CalibrationTools.AllocateDisplaySlot()
-        MelriZaCommonModule.ControlCache(slot) = New Dictionary(Of Integer, TalvaLor.CtrlWinClass)
-        With MelriZaCommonModule.FormStates(slot)
-            .Databasepath = "."
-            .DatabaseName = "PAGE"
-            .DatabaseExtension = ".WDB"
-            .Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY
-        End With
-        CalibrationTools.CreateWindowForm(slot, 0, 0, 800, 600, Nothing, "", "", "PAGE", True, True)
-        MelriZaCommonModule.ItemControllers(slot).ShowWindow()
-        MelriZaCommonModule.FormStates(slot).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = True
-        Return MelriZaCommonModule.ItemControllers(slot)
+        Return MelriZaCommonModule.ItemControllers(MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE"))
     End Function
 
     Private Shared Function Controls(ByVal slot As Integer) As List(Of TalvaLor.CtrlWinClass)
@@ -151,12 +140,13 @@ Public Class MelriZaDisplayTests
             page.BuildControl(ctrl)
         Next
         page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
+        Dim saved As String = MelriZaCommonModule.FormStates(0).Databasepath & "\PAGE.WDBX"
 
         ' The program started again, with no page open.
         ClosePages()
         MelriZaCommonModule.ControlCache.Clear()
         MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
-        Dim opened As Integer = CalibrationTools.OpenDeviceWindow(".\PAGE.WDBX", True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, "")
+        Dim opened As Integer = CalibrationTools.OpenDeviceWindow(saved, True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, "")
         Assert.True(opened >= 0)
         Dim back As List(Of TalvaLor.CtrlWinClass) = Controls(opened).OrderBy(Function(c) c.tipo).ToList()
         Assert.Equal({2S, 5S}, back.Select(Function(c) c.tipo).ToArray())
@@ -164,26 +154,6 @@ Public Class MelriZaDisplayTests
         Assert.Equal({16, 24}, {back(0).posx, back(0).posy})
         Assert.All(back, Sub(c) Assert.Equal(0, c.VarAddressAndSize.VarSource.StaticTableIndex))
         Assert.All(back, Sub(c) Assert.Equal("ENGINE", c.DbMisBasePuro_get()))
-    End Sub
-
-    <Fact>
-    Public Sub NewPageOfTheDisplayListIsSavedAndOpenedBack()
-        ' The display list's New page: an empty page of the profile's folder, open in the editor.
-        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("TANK")
-        Assert.True(slot >= 0)
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
-        page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, 43, 21, 0))
-        page.HandlePopupCommand("WINEDITOR_POPUP_TEXT")
-        page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
-        Dim file As String = MelriZaCommonModule.FormStates(slot).Databasepath & "\TANK.WDBX"
-
-        ClosePages()
-        MelriZaCommonModule.ControlCache.Clear()
-        MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
-        Dim opened As Integer = CalibrationTools.OpenDeviceWindow(file, True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, "")
-        Assert.True(opened >= 0)
-        Dim text As TalvaLor.CtrlWinClass = Assert.Single(Controls(opened))
-        Assert.Equal({"TEXT", "40", "24"}, {text.CustomTitle, CStr(text.posx), CStr(text.posy)})
     End Sub
 
     <Fact>
