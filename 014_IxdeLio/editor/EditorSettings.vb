@@ -1,7 +1,5 @@
 Imports System.IO
 
-' The window's file set only (EDITOR_WINDOW, see IxdeLio2.vbproj).
-#If EDITOR_WINDOW Then
 Namespace IxdeLio
 ''' <summary>
 ''' The editor's own settings kept between runs (its window writes them when it closes) and the request to
@@ -25,6 +23,21 @@ Module AppSettings
         Directory.CreateDirectory(folder)
         Return Path.Combine(folder, "IxdeLio2Settings.xml")
     End Function
+
+    ''' <summary>What the export window (Asap2Export.ExportForm) writes: the ASAP2 description (.A2L) or the HTML page of the device.</summary>
+    Public Enum ExportMode
+        Export
+        Exporthtml
+    End Enum
+
+    ''' <summary>Set once the export window's name checks are built: their grids' edits are checked only then.</summary>
+    Public unk4eMyFUe As Boolean
+    ''' <summary>The name checks look only at the objects marked for the export (Exportable; Open for an HTML page of the open ones only).</summary>
+    Public uMv4qxd9Q9 As Boolean
+    ''' <summary>The HTML page shows only the objects marked Open.</summary>
+    Public Neh4KnMkfI As Boolean
+    ''' <summary>The export window shows the calibrations' validation beside the channels'.</summary>
+    Public ejT4go5Vb7 As Boolean
 
 End Module
 
@@ -80,4 +93,3 @@ Module FunctionModule
 
 End Module
 End Namespace
-#End If

@@ -54,4 +54,45 @@ Public Class DalmeTraFileTests
         Assert.Equal(New Byte() {5, 5}, File.ReadAllBytes("OUT.BIN").Skip(14).ToArray())
         Assert.Equal({}, Opening("OUT.BIN", opened))
     End Sub
+    <Fact>
+    Public Sub TheStandInsPermissionKeyAllowsNoEcuPage()
+        ' A window on line, its client connected to the ECU stand-in as the line's start connects it.
+        With AppState.CalibrationGlobals.Calibrations(2)
+            Assert.True(.ECTCommObj.SCO_InitComunicazione("tests"))
+            .FormLoaded = True
+            .BasicCalibrationInfo.TabelType = 1
+        End With
+        AppState2.CalibrationEditorModule.IsOnline = True
+        Try
+            ' The table switch reads the key (from the ECU, not the copy read at connection) before an ECU page is read.
+            FeatureAccess.CursorManager.abilita_bottoni_per_marcia_calib(True)
+            Assert.False(FeatureAccess.CursorManager.DiordinaryCalibLoadingAllowed)
+            ' Read, granting nothing: the reason the editor reports with its refusal (message 1400).
+            Assert.Equal(TalvaLor.SyneBex.RAGIONE_FALLIMENTO.COMUNICAZIONE_OK, AppState.CalibrationGlobals.Calibrations(2).ECTCommObj.RisultatoLetturaAutorizzazioni_RagioneFallimento)
+        Finally
+            AppState2.CalibrationEditorModule.IsOnline = False
+            AppState.CalibrationGlobals.Calibrations(2).FormLoaded = False
+            AppState.CalibrationGlobals.Calibrations(2).ECTCommObj.SCO_ChiudiServerComunicazione()
+        End Try
+    End Sub
+    <Fact>
+    Public Sub ReloadOpensTheWindowsCalibrationAgainFromItsFile()
+        DalmeTraDevice.UseCalibrationDevice()
+        File.WriteAllText("MAP.TAB", "1 2 3 4 5 6 7 8 9 10 11 12 13 14 15 16" & vbCrLf)
+        DalmeTraDevice.Opened("MAP.TAB")
+        AppState.CalibrationGlobals.Calibrations(0).Tabella_array_0based(0) = 99
+        AppState.CalibrationGlobals.CalibrationMenus(0).Reloadmenu.PerformClick()
+        Assert.Equal(CByte(1), AppState.CalibrationGlobals.Calibrations(0).Tabella_array_0based(0))
+    End Sub
+
+    <Fact>
+    Public Sub CloseClosesTheCalibrationWindow()
+        Dim window As New DalmeTra.CalibC(3, Nothing)
+        Call New Form().Controls.Add(window)
+        AppState.CalibrationGlobals.CalibrationMenus(3) = window
+        AppState.CalibrationGlobals.Calibrations(3).FormLoaded = True
+        window.Closemenu2.PerformClick()
+        Assert.False(AppState.CalibrationGlobals.Calibrations(3).FormLoaded)
+        Assert.False(window.Visible)
+    End Sub
 End Class

@@ -156,8 +156,11 @@ Public Class DalmeTraGridTests
         OpenMap(0)
         Dim grid As DataGridView = DalmeTraStart.Part(Of DataGridView)(window, "Grid_New")
         Dim shown = Function() String.Join(";", grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join(",", r.Cells.Cast(Of DataGridViewCell).Skip(1).Where(Function(c) c.OwningColumn.Visible).Select(Function(c) CStr(c.Value)))))
-        ' The breakpoints and values shown. BUTTON07 on the breakpoint 4: its column is hidden.
+        ' BUTTON04 on the breakpoint 4 turns the breakpoint editing on: its buttons show.
         grid.CurrentCell = grid.Rows(0).Cells(2)
+        Click("BUTTON04")
+        Assert.Equal({True, True, True}, {"BUTTON05", "BUTTON06", "BUTTON07"}.Select(Function(b) window.GetToolbarItemVisibility(window.ToolStripVettore.Items(b))))
+        ' The breakpoints and values shown. BUTTON07 deletes the breakpoint 4: its column is hidden.
         Click("BUTTON07")
         Assert.Equal("3,5;8,10;11,13", shown())
         ' BUTTON05 on the axis asks a new breakpoint, 6 typed: the hidden column takes it, its values extended.
@@ -175,6 +178,8 @@ Public Class DalmeTraGridTests
         answer.Stop()
         Assert.Equal("3,5,6;8,10,10;11,13,13", shown())
         Click("BUTTON09")
+        Click("BUTTON04")
+        Assert.False(window.GetToolbarItemVisibility(window.ToolStripVettore.Items("BUTTON05")))
     End Sub
 
     <Fact>
@@ -196,7 +201,7 @@ Public Class DalmeTraGridTests
         ' The main window's timer pairs the loaded windows; the compare menu turns on the compare of raw values.
         Calibration.Comparison.ComparisonHelpers.RefreshMenus(False)
         Assert.Equal(1, AppState.CalibrationGlobals.Calibrations(0).finestra_confronto)
-        Calibration.Comparison.ComparisonHelpers.CycleCompareMode(ComparisonModes.COMPARE_DISPLAY_ID_VAL)
+        Calibration.Comparison.ComparisonHelpers.CycleCompareMode(ComparisonModes.COMPARE_TS_BB)
         SelectMap(0)
         SelectMap(1)
         For Each index As Integer In {0, 1}
@@ -206,5 +211,29 @@ Public Class DalmeTraGridTests
             ' The second value of the map's second row, 12 here and 20 there.
             Assert.Equal({"2,2"}, marked.ToArray())
         Next
+    End Sub
+    <Fact>
+    Public Sub CompareWithAReferenceFileMarksTheDifferingCells()
+        DalmeTraDevice.UseCalibrationDevice()
+        ' The reference file in a window of its own (File -> Load reference calibration), linked as that menu links it.
+        OpenMap(1, 8, 9, 10, 11, 20, 13)
+        OpenMap(0)
+        AppState.CalibrationGlobals.Calibrations(1).ReferenceCalibrationType = True
+        AppState.CalibrationGlobals.Calibrations(0).ReferenceCalibrationIndex = 1
+        AppState.CalibrationGlobals.Calibrations(0).ReferenceCalibrationLoaded = True
+        Try
+            Calibration.Comparison.ComparisonHelpers.RefreshMenus(False)
+            SelectMap(0)
+            Dim grid As DataGridView = DalmeTraStart.Part(Of DataGridView)(window, "Grid_New")
+            Dim marked = From row As DataGridViewRow In grid.Rows From cell As DataGridViewCell In row.Cells
+                         Where cell.Style.BackColor <> CalneZa.ECTConst.COLORE_VALORI AndAlso cell.Style.BackColor <> CalneZa.ECTConst.COLORE_INTESTAZIONI AndAlso Not cell.Style.BackColor.IsEmpty
+                         Select cell.RowIndex & "," & cell.ColumnIndex & "," & cell.Style.BackColor.Name
+            ' Only the value lower than the reference's (12 here, 20 there).
+            Assert.Equal({"2,2," & CalneZa.ECTConst.COLORE_MODIFICHE_MINUS.Name}, marked.ToArray())
+        Finally
+            AppState.CalibrationGlobals.Calibrations(1).ReferenceCalibrationType = False
+            AppState.CalibrationGlobals.Calibrations(0).ReferenceCalibrationLoaded = False
+            AppState.CalibrationGlobals.Calibrations(0).ReferenceCalibrationIndex = -1
+        End Try
     End Sub
 End Class

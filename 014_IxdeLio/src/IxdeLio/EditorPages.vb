@@ -12,9 +12,12 @@ Module EditorPages
     Private ArrayPanels(3) As ArrayContainerControl
     Private MemoryPanel As Memory_Control
 
+    ''' <remarks>The panel is known before its constructor runs, so the panel's own calls of its getter there reach it.</remarks>
     Private Function Placed(Of T As {Control, New})(ByRef panel As T, ByVal page As Panel) As T
         If panel Is Nothing Then
-            panel = New T With {.Dock = DockStyle.Fill}
+            panel = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(T)), T)
+            GetType(T).GetConstructor(Type.EmptyTypes).Invoke(panel, Nothing)
+            panel.Dock = DockStyle.Fill
             page.Controls.Add(panel)
         End If
         Return panel
@@ -63,6 +66,41 @@ Module EditorPages
 
     Public Function GetCalibrationCuboidsControl() As ArrayContainerControl
         Return ArrayPanel(3, frmDeviceEditor.Cuboids_Sfondo)
+    End Function
+
+    ' The window's navigator handlers name the array panels as the first commit's ArrayGlobals does: variables
+    ' the shared axes (kind 0), calibrations the curves (kind 1), then, in the same order, tables the maps and
+    ' identifiers the cuboids.
+    Public Function VariablesEditor() As ArrayContainerControl
+        Return GetCalibrationSharedAxesControl()
+    End Function
+
+    Public Function VariablesBinding() As BindingSource
+        Return VariablesEditor().MyNavigator.BindingSource
+    End Function
+
+    Public Function CalibrationsEditor() As ArrayContainerControl
+        Return GetCalibrationCurvesControl()
+    End Function
+
+    Public Function CalibrationsBinding() As BindingSource
+        Return CalibrationsEditor().MyNavigator.BindingSource
+    End Function
+
+    Public Function TablesEditor() As ArrayContainerControl
+        Return GetCalibrationMapsControl()
+    End Function
+
+    Public Function TablesBinding() As BindingSource
+        Return TablesEditor().MyNavigator.BindingSource
+    End Function
+
+    Public Function IdentifiersEditor() As ArrayContainerControl
+        Return GetCalibrationCuboidsControl()
+    End Function
+
+    Public Function IdentifiersBinding() As BindingSource
+        Return IdentifiersEditor().MyNavigator.BindingSource
     End Function
 
 End Module

@@ -303,8 +303,68 @@ Partial Public Class CalibC
             dialog.Filter = extension & " file (*." & extension & ")|*." & extension
             dialog.Title = Localization.LanguageStrings.GetText("OPEN_XCALIBRATION_TITLE", "STANDARD_OPEN")
             If dialog.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
-            CalibrationFiles.CalibrationLoader.ApplyCalibrationFromXml(myWindowIndex, dialog.FileName, CType(keyField, KeyFieldEnum))
+            ImportValues(keyField, kind, dialog.FileName)
         End Using
+    End Sub
+
+    ''' <summary>The values of a CDFX file (kind "|CDFX|", read as File open reads one, the table kept) or of an ECSX file into this window's calibration, shown again in the tree and the grid.</summary>
+    Public Sub ImportValues(ByVal keyField As Integer, ByVal kind As String, ByVal fileName As String)
+        If kind = "|CDFX|" Then
+            With AppState.CalibrationGlobals.Calibrations(myWindowIndex)
+                Dim device As New DataSet
+                Dim flags(3) As Boolean, encrypted, pp As Boolean, checksumHigh, checksumLow As Byte
+                Dim counts(4) As Integer
+                If Not .CalibECTDevicesXMLClassObj.MyReadXML_device_MACRO(AppForms.AppRoot.MainForms.MainWindow, CalibrationEditor.ApplicationModule.RemoteDeviceManagement, CalibrationEditor.ApplicationModule.CurrentAlterDevice, device, .Device_selezionato_fullPathDeviceName, flags(0), 0, flags(1), flags(2), checksumHigh, checksumLow, Not CalibrationEditor.ApplicationModule.IsDirty, encrypted, pp, False) Then Exit Sub
+                If Not .ReadCdfx(AppState2.CalibrationEditorModule.IsOnline, CalibrationEditor.ApplicationModule.IsDirty, AppForms.AppRoot.MainForms.MainWindow, tutti.Text, myWindowIndex, device, fileName, False, CType(keyField, KeyFieldEnum), counts(0), counts(1), counts(2), counts(3), counts(4)) Then Exit Sub
+            End With
+            AppState.CalibrationGlobals.SetTableModified(myWindowIndex, True)
+        Else
+            CalibrationFiles.CalibrationLoader.ApplyCalibrationFromXml(myWindowIndex, fileName, CType(keyField, KeyFieldEnum))
+        End If
+        ' The tree's values (as it shows them when built) and the grid.
+        For objectIndex As Integer = 1 To AppState.CalibrationGlobals.Calibrations(myWindowIndex).num_oggetti
+            CalibrationGridHelper.UpdateGroupCells(myWindowIndex, objectIndex, "cvalue", CalibrationGridHelper.GetObjectTypeLabel(myWindowIndex, objectIndex))
+        Next
+        ElencoGruppiEOggettiTreeDEV_SelectionChanged_Code()
+    End Sub
+#End Region
+
+#Region "File open and save"
+    ''' <summary>Open: a calibration file of the window's device into the window, a changed calibration offered for saving first.</summary>
+    Private Sub loadfromfilemenu2_Click(ByVal sender As Object, ByVal e As EventArgs) Handles loadfromfilemenu2.Click
+        Dim cancelled As Boolean
+        CalibrationGridHelper.AskSaveModifiedCalibration(myWindowIndex, 0, cancelled, False)
+        If cancelled Then Exit Sub
+        AppState.CalibrationGlobals.Calibrations(myWindowIndex).BasicCalibrationInfo.TabelType = 0
+        CalibrationFiles.CalibrationLoader.OpenCalibrationFile(myWindowIndex, "", False)
+    End Sub
+
+    ''' <summary>Save: back to the calibration's file in its format (a new one through Save as), as the question on closing saves it.</summary>
+    Private Sub Savetofilemenu2_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Savetofilemenu2.Click
+        Dim done As Boolean
+        With AppState.CalibrationGlobals.Calibrations(myWindowIndex)
+            If .NewToBeSaved OrElse .file_tabella = "" Then
+                CalibrationGridHelper.SaveCalibrationFile(AppForms.AppRoot.MainForms.MainWindow, myWindowIndex, False, done)
+            Else
+                CalibrationGridHelper.SaveCalibrationTableToFile(myWindowIndex, .file_tabella, False, done)
+            End If
+        End With
+    End Sub
+
+    ''' <summary>Reload: the window's calibration again from its file (or ECU page), as the workspace opens an entry into a window, a changed one offered for saving first.</summary>
+    Private Sub Reloadmenu_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Reloadmenu.Click
+        Dim cancelled As Boolean
+        CalibrationGridHelper.AskSaveModifiedCalibration(myWindowIndex, 0, cancelled, False)
+        If cancelled Then Exit Sub
+        With AppState.CalibrationGlobals.Calibrations(myWindowIndex)
+            CalibrationWorkspace.WorkspaceStorage.AddCalibrationEntry(myWindowIndex, .file_tabella, .Device_selezionato_DeviceKey, .device_selezionato_descrizione_IDSymbol, .Requested_Calibration_Type, .BasicCalibrationInfo.TabelType, .nome_descrittore, .BasicCalibrationInfo.Calibration1BasedIndex, .indice_oggetto)
+        End With
+    End Sub
+
+    ''' <summary>Close: the calibration window closes, as the main window closes each on exit.</summary>
+    Private Sub Closemenu2_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Closemenu2.Click
+        CalibrationEditor2.CalibrationFormHelper.HideCalibrationForm(myWindowIndex, False)
+        CalibrationEditor2.CalibrationFormHelper.RefreshAllForms()
     End Sub
 #End Region
 

@@ -3,7 +3,7 @@ Imports AppState.CalibrationGlobals
 Namespace DalmeTra
 ''' <summary>
 ''' The start of a calibration window: the device whose calibration it edits, and whether it is
-''' opened from a file or read from the ECU's calibration page (on line). Cancel closes the window.
+''' opened from a file or read from the ECU's calibration page (on line). Cancel leaves the window empty (File → Open or Close).
 ''' </summary>
 Public Class Opener
     Inherits Form
@@ -71,8 +71,11 @@ Public Class Opener
             .Device_selezionato_fullPathDeviceName = .CalibECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(deviceIndexes(deviceList.SelectedIndex))
             If fromEcu.Checked Then
                 .BasicCalibrationInfo.TabelType = 1
+                ' The window's line, as the line's start opens it for each window on an ECU page.
+                Calibration.Utilities.CalibrationUtilities.InitializeCommunication(windowIndex, False)
                 CalibrationFiles.CalibrationLoader.LoadDeviceCalibrationTable(windowIndex, CInt(tableNumber.Value))
-                opened = True
+                ' The page is read as the workspace reads one: the table switch asks the line's permission key first.
+                opened = CalibrationFiles.CalibrationLoader.SwitchCalibrationTable(windowIndex, CInt(tableNumber.Value), App.Calibration.CalibrationGridHelper.GetEditableCalibrationCount(windowIndex, .Requested_Calibration_Type, deviceIndexes(deviceList.SelectedIndex)), .nome_descrittore, True)
             Else
                 .BasicCalibrationInfo.TabelType = 0
                 opened = CalibrationFiles.CalibrationLoader.OpenCalibrationFile(windowIndex, "", False)
@@ -80,7 +83,7 @@ Public Class Opener
         End With
     End Sub
 
-    ''' <summary>A window left without a calibration (cancelled or not opened) is closed again.</summary>
+    ''' <summary>A window left without a calibration (cancelled or not opened) stays, its menus set for no calibration.</summary>
     Protected Overrides Sub OnFormClosed(ByVal e As FormClosedEventArgs)
         MyBase.OnFormClosed(e)
         If Not opened Then CalibrationEditor2.CalibrationFormHelper.CloseCalibrationEditor(windowIndex)
