@@ -73,7 +73,8 @@ Public Class MelriZaDisplayTests
 
     ' An empty page as the display list's New page makes it (slot 0, USER\<profile>.USR\PAGE.WIN).
     Private Function NewPage() As VEAXKUri1SumupvQThgK.DisplayController
-        Return MelriZaCommonModule.ItemControllers(MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE"))
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        Return MelriZaCommonModule.ItemControllers(slot)
     End Function
 
     Private Shared Function Controls(ByVal slot As Integer) As List(Of TalvaLor.CtrlWinClass)
