@@ -71,19 +71,9 @@ Public Class MelriZaDisplayTests
         Next
     End Sub
 
-    ' An empty page in slot 0, its database PAGE.WDB in the test's folder, as the page's opening leaves it.
+    ' An empty page as the display list's New page makes it (slot 0, USER\<profile>.USR\PAGE.WIN).
     Private Function NewPage() As VEAXKUri1SumupvQThgK.DisplayController
-        Dim slot As Short = CalibrationTools.AllocateDisplaySlot()
-        MelriZaCommonModule.ControlCache(slot) = New Dictionary(Of Integer, TalvaLor.CtrlWinClass)
-        With MelriZaCommonModule.FormStates(slot)
-            .Databasepath = "."
-            .DatabaseName = "PAGE"
-            .DatabaseExtension = ".WDB"
-            .Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY
-        End With
-        CalibrationTools.CreateWindowForm(slot, 0, 0, 800, 600, Nothing, "", "", "PAGE", True, True)
-        MelriZaCommonModule.ItemControllers(slot).ShowWindow()
-        MelriZaCommonModule.FormStates(slot).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = True
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
         Return MelriZaCommonModule.ItemControllers(slot)
     End Function
 
@@ -151,12 +141,13 @@ Public Class MelriZaDisplayTests
             page.BuildControl(ctrl)
         Next
         page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
+        Dim saved As String = MelriZaCommonModule.FormStates(0).Databasepath & "\PAGE.WDBX"
 
         ' The program started again, with no page open.
         ClosePages()
         MelriZaCommonModule.ControlCache.Clear()
         MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
-        Dim opened As Integer = CalibrationTools.OpenDeviceWindow(".\PAGE.WDBX", True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, "")
+        Dim opened As Integer = CalibrationTools.OpenDeviceWindow(saved, True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, "")
         Assert.True(opened >= 0)
         Dim back As List(Of TalvaLor.CtrlWinClass) = Controls(opened).OrderBy(Function(c) c.tipo).ToList()
         Assert.Equal({2S, 5S}, back.Select(Function(c) c.tipo).ToArray())

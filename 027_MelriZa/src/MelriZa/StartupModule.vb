@@ -22,6 +22,8 @@ Module StartupModule
         AppContext.AppContext.ModalDialogForm = New CalneZa.AboutBox(My.Application.Info)
         AppContext.AppContext.GridFilterService = New TalvaLor.CalibrationModifier(AppContext.AppContext.RemoteDeviceManager, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), ApplicationID)
         AppContext.AppContext.Devices = TalvaLor.EvneZa.GetIps(False)
+        ' The device list of the data folder, as a device change reloads it (RefreshAllDevices); the pages' devices are looked up in it.
+        AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, AppContext.AppContext.RemoteDeviceManager, AppContext.AppContext.AlterDeviceMode, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), False, True, False)
         ' The profile (the registry's UserName without its .USR; DEFAULT when none), under which the
         ' settings and the workspace are kept.
         ClientHelpers.ClientUtilityModule.LastDeviceName = CStr(RegistryUtilityModule.GetJalriRiaSettingRegistryValue("UserName", "DEFAULT"))
@@ -31,6 +33,12 @@ Module StartupModule
         ' One free window slot (AllocateDisplaySlot reuses or grows them).
         MelriZaCommonModule.FormStates = {New DisplayFormStateClass()}
         AppContext.AppContext.RunningFromExe = True
+        ' When the main window is first shown: the workspace the main menu handed over
+        ' (Workspace\~Import_Display, deleted at the close) and the fixed area saved at the last close.
+        MelriZaCommonModule.CFG_AUTORESTORE = True
+        MelriZaCommonModule.ValidationPassed = True
+        ' A page is saved with its XML (.WDBX) beside its database.
+        AppContext.AppContext.ExportDataWindowEnabled = True
         Return online
     End Function
 
