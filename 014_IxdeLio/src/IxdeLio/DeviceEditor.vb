@@ -218,6 +218,7 @@ Partial Friend Class frmDeviceEditor
 		setConnected(True)
 		
 		EditorControl.ReadElfActive = True
+		CaricaStrutturaAC(False)
 	End Sub
 	
 End Class

@@ -153,7 +153,8 @@ Partial Public Class ElfClass
         dtMainData.Columns.Add(column)
 
         row = dtMainData.NewRow()
-        row("fileName") = FileName
+        ' The reader runs in Bin, so it gets the file by its full local path.
+        row("fileName") = LocalProgramPath(FileName)
         row("idSymbolName") = NomeVarDaIndividuare
         row("idSymbolAddress") = 0
         row("idSymbolValue") = ""

@@ -176,7 +176,7 @@ Partial Friend Class frmDeviceEditor
 
     ''' <summary>The ELF file the device is validated against (its full path), its date in elfDate.</summary>
     Private Function Validating_newversion(ByRef elfDate As Date) As String
-        Return GetElfFullPath(GetELFName(elfDate))
+        Return GetELFName(elfDate)
     End Function
 
     ''' <summary>The device validated against the ELF (the load's call of OpenElf_DialogConfirmation, same arguments).</summary>

@@ -8,9 +8,9 @@ Namespace CommonForms
 ''' </summary>
 Module u7m9xa00ThIPqItsxYvl
 
-    ''' <summary>The ELF fileName (its name as the device keeps it) read again for the device, with the window's ELF settings.</summary>
+    ''' <summary>The ELF fileName (GetELFName's full path) read again for the device, with the window's ELF settings.</summary>
     Public Sub kXi00o4NgEx(ByVal fileName As String, ByVal checkSumEnabled As Boolean, ByVal elfEcuComp As Boolean, ByVal selectedEcuComp As String, ByVal selectedInsideFiles As Boolean, ByRef onlyCheckSumMessage As Boolean)
-        frmDeviceEditor.OpenElf_DialogConfirmation(frmDeviceEditor.GetElfFullPath(fileName), checkSumEnabled, elfEcuComp, selectedEcuComp, selectedInsideFiles, onlyCheckSumMessage)
+        frmDeviceEditor.OpenElf_DialogConfirmation(fileName, checkSumEnabled, elfEcuComp, selectedEcuComp, selectedInsideFiles, onlyCheckSumMessage)
     End Sub
 
     ''' <summary>The general page's kernel boxes shown again.</summary>
