@@ -138,13 +138,20 @@ Namespace DorroLio
         ''' <summary>
         ''' Checks the device's variables: each has a name unique in its table and an address that
         ''' reads as a number, and the scaling and group it names exist. The result is written into
-        ''' the device's ValidationResult and the device saved (modified). displayError shows the
-        ''' faults found. elf is not read here: the check of the addresses against an ELF is the ELF
-        ''' tools' (FrmELFSymbolsCheck).
+        ''' the device's ValidationResult and the device saved. An ELF device (ELFData's ELFName) has its
+        ''' ELF (ELF folder beside the device's folder) read through elf (readElfOk) and each variable's
+        ''' address checked against it. displayError shows the faults found.
         ''' </summary>
-        Public Function SimpleDatabaseValidation(ByVal sharedVars As IxdeLioSharedVariablesClass, ByVal device As ECTDevice, ByVal elf As IxdeLio.ElfClass, ByRef displayError As Boolean, ByRef deviceToReload As Boolean, ByRef modified As Boolean) As Boolean
+        Public Function SimpleDatabaseValidation(ByVal sharedVars As IxdeLioSharedVariablesClass, ByVal device As ECTDevice, ByVal elf As IxdeLio.ElfClass, ByRef displayError As Boolean, ByRef deviceToReload As Boolean, ByRef readElfOk As Boolean) As Boolean
             Dim faults As New List(Of String)
             Dim data As DataSet = device.DeviceDataSet
+            Dim elfName As String = If(data.Tables.Contains("ELFData") AndAlso data.Tables("ELFData").Rows.Count > 0, CalneZa.StringModule.StringaNonNull(data.Tables("ELFData").Rows(0), "ELFName"), "")
+            If elfName <> "" AndAlso elf IsNot Nothing Then
+                Dim elfFile As String = Path.Combine(Path.GetDirectoryName(Path.GetDirectoryName(CalneZa.ProcessAndWindowModule.LocalProgramPath(device.DeviceFileName))), "ELF", elfName & ".ELF")
+                Dim prefixes As List(Of String) = CalneZa.StringModule.StringaNonNull(data.Tables("ELFData").Rows(0), "ExcludedPrefixes").Split({";"c, ","c}, StringSplitOptions.RemoveEmptyEntries).ToList()
+                readElfOk = elf.LoadElfForValidation(True, elfFile, prefixes, False, New List(Of TALDARIO.ELF.Sections.Dwarf_analyzer.AddressRange), False, "", 0, "", 0)
+                If readElfOk Then CheckAddressesAgainstElf(data, elf, faults, False) Else faults.Add(elfFile)
+            End If
             Dim scalings As DataTable = If(data.Tables.Contains("CalibrationScalings"), data.Tables("CalibrationScalings"), Nothing)
             Dim groups As DataTable = If(data.Tables.Contains("Groups"), data.Tables("Groups"), Nothing)
             For Each tableName As String In VariableTables
@@ -177,13 +184,36 @@ Namespace DorroLio
                 Dim validation As DataTable = data.Tables("ValidationResult")
                 If validation.Rows.Count = 0 Then validation.Rows.Add(validation.NewRow())
                 If validation.Columns.Contains("OverallValidationResult") Then validation.Rows(0)("OverallValidationResult") = result
-                modified = device.SimpleDeviceDatabaseSave(False, sharedVars.extern_TraslationsAreCollapsed)
+                device.SimpleDeviceDatabaseSave(False, sharedVars.extern_TraslationsAreCollapsed)
             End If
             If displayError AndAlso Not result AndAlso Not sharedVars.SlaveMode Then
                 MsgBox(String.Join(vbCrLf, faults), MsgBoxStyle.Exclamation, device.DeviceFileName)
             End If
             Return result
         End Function
+
+        ''' <summary>
+        ''' A fault for each variable whose name the ELF does not hold or whose address differs from its ELF
+        ''' variable's; with correct the ELF's address is written into the variable.
+        ''' </summary>
+        Public Sub CheckAddressesAgainstElf(ByVal data As DataSet, ByVal elf As IxdeLio.ElfClass, ByVal faults As List(Of String), ByVal correct As Boolean)
+            For Each tableName As String In VariableTables
+                If Not data.Tables.Contains(tableName) OrElse Not data.Tables(tableName).Columns.Contains("Address") OrElse Not data.Tables(tableName).Columns.Contains("FactoryName") Then Continue For
+                For Each row As DataRow In data.Tables(tableName).Rows
+                    Dim name As String = CalneZa.StringModule.StringaNonNull(row, "FactoryName")
+                    If name = "" Then Continue For
+                    If Not elf.VariableMap.ContainsKey(name) Then
+                        faults.Add(tableName & ": " & name & " not in the ELF")
+                        Continue For
+                    End If
+                    Dim elfAddress As Long = elf.ListaVariabiliElfOriginale(elf.VariableMap(name)).DaDll.Address
+                    Dim address As String = CalneZa.StringModule.StringaNonNull(row, "Address")
+                    If CLng(CalneZa.StringModule.ValTollerante_EsaDecSeparatori(address, False)) = elfAddress Then Continue For
+                    faults.Add(tableName & ": " & name & " address " & address & ", in the ELF 0x" & CalneZa.StringModule.FixedSizeAddressHex(CULng(elfAddress), 4))
+                    If correct Then row("Address") = "0x" & CalneZa.StringModule.FixedSizeAddressHex(CULng(elfAddress), 4)
+                Next
+            Next
+        End Sub
 
         ''' <summary>False when two groups have the same name in language languageIndex; the list gets each such name.</summary>
         Public Function CheckIfSubGroupsNamesAreUnique(ByVal languageIndex As Integer, ByVal device As ECTDevice, ByVal duplicates As List(Of IncompatibleDuplicateSubGroupIDClass)) As Boolean

@@ -184,14 +184,17 @@ Partial Friend Class frmDeviceEditor
         OpenElf_DialogConfirmation(elfFile, checkSumEnabled, elfEcuComp, selectedEcuComp, selectedInsideFiles, onlyCheckSumMessage)
     End Sub
 
-    ''' <summary>The ELF read for the device's validation with the window's ELF settings; its variables then fill the ELF lists.</summary>
+    ''' <summary>The ELF read for the device's validation with the window's ELF settings (its variables then fill the ELF lists), the device's addresses set to the ELF's.</summary>
     Friend Sub OpenElf_DialogConfirmation(ByVal elfFile As String, ByVal checkSumEnabled As Boolean, ByVal elfEcuComp As Boolean, ByVal selectedEcuComp As String, ByVal selectedInsideFiles As Boolean, ByVal onlyCheckSumMessage As Boolean)
         If ElfClassObject Is Nothing Then ElfClassObject = New IxdeLio.ElfClass
         Dim errorText As String = ""
         Dim errorNumber As Long
         If Not System.IO.File.Exists(elfFile) Then Exit Sub
         Me.Cursor = Cursors.WaitCursor
-        ElfClassObject.LoadElfForValidation(True, elfFile, ExcludedPrefixesList(), useIncludedAddresses.Checked, ParseIncludedAddressRanges(False), False, "", 0, errorText, errorNumber)
+        If ElfClassObject.LoadElfForValidation(True, elfFile, ExcludedPrefixesList(), useIncludedAddresses.Checked, ParseIncludedAddressRanges(False), False, "", 0, errorText, errorNumber) Then
+            ECTDeviceValidationModule.CheckAddressesAgainstElf(DeviceDataSet, ElfClassObject, New List(Of String), True)
+            If DeviceDataSet.HasChanges Then MakeSaveButtonsAvailable(False)
+        End If
         Me.Cursor = Cursors.Default
     End Sub
 
