@@ -77,8 +77,8 @@ Partial Public Class FrmELFSymbolsCheck
     Private _destinationBytes As Byte()
     Private _errorIndexes As Integer()
 
-    ''' <summary>The device table whose names the form checks against the ELF and fills from it (Channels, CalibrationValues ...).</summary>
-    Public CurrentTable As DataTable
+    ''' <summary>The device table whose names the form checks against the ELF and fills from it (Channels, CalibrationValues ...), set before the form is made (its constructor reads it).</summary>
+    Public Shared CurrentTable As DataTable
     ''' <summary>The calibration type (its ID) whose objects are checked, "" for all; its address range bounds the ELF variables offered.</summary>
     Public SelectedTable As String = ""
     Private SelectedTableStartAddress As Long

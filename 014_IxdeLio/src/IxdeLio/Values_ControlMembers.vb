@@ -374,6 +374,7 @@ Partial Public Class Values_Control
 
     ''' <summary>The values of another device added: the ELF variables picked from the editor's ELF.</summary>
     Private Sub CaricaParametriDaDispositivo(ByVal nomeTabella As String)
+        FrmELFSymbolsCheck.CurrentTable = DeviceDataSet.Tables(nomeTabella)
         Using elenco As New FrmELFSymbolsCheck
             elenco.ShowDialog(FindForm())
         End Using
