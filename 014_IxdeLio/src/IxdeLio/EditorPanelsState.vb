@@ -84,7 +84,12 @@ End Namespace
 
 Namespace IxdeLio
 Partial Class Values_Control
-    Private OnlyELFSections As Boolean
+    ''' <summary>An ELF device's values are ELF variables: picked from the ELF (Complete with device), not added by hand.</summary>
+    Private ReadOnly Property OnlyELFSections As Boolean
+        Get
+            Return Using_ELF_For_Validation
+        End Get
+    End Property
 End Class
 End Namespace
 

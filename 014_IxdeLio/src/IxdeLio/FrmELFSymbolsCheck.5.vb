@@ -6,8 +6,17 @@ Namespace IxdeLio
 Partial Public Class FrmELFSymbolsCheck
     Inherits Form
 
-    Private Vvy01Ped2lH As ListaVariabiliElfe
-    Private KXK01XJAARA As ListaVariabiliElfe
+    ' The structured and the complete list (ListaStrutturatainVB6, ListaComplessainVB6 of the constructor's piece).
+    Private ReadOnly Property Vvy01Ped2lH As ListaVariabiliElfe
+        Get
+            Return ListaStrutturatainVB6
+        End Get
+    End Property
+    Private ReadOnly Property KXK01XJAARA As ListaVariabiliElfe
+        Get
+            Return ListaComplessainVB6
+        End Get
+    End Property
     Private YpB017VBQ2s As Integer
     Private HL601R6LOyM As Integer()
 

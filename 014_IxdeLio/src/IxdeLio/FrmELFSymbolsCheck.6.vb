@@ -68,7 +68,8 @@ Partial Public Class FrmELFSymbolsCheck
 
     Private Sub ListsTabControl_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ListsTabControl.SelectedIndexChanged
 
-        If Not HasBeenScaled Then
+        ' Mono raises the event while the search mode's switch clears the pages (no page selected).
+        If Not HasBeenScaled AndAlso ListsTabControl.SelectedTab IsNot Nothing Then
             Dim NomeCercato As String = NewName.Text
             AggiornaListaVariabili(NomeCercato, False)
         End If
