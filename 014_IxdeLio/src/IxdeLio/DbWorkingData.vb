@@ -1,7 +1,7 @@
 Namespace IxdeLio
 ''' <summary>
 ''' The ELF symbols form's working state as its opener leaves it (ModIsActive and AlignLast in the form's second copy):
-''' the changes panel shown, the last row made current. No opener in the editor sets them.
+''' the changes panel shown (the values' and arrays' Complete with device set it), the last row made current.
 ''' </summary>
 Module DbWorkingData
 

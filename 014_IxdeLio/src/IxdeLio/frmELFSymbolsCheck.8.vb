@@ -11,7 +11,7 @@ Partial Public Class FrmELFSymbolsCheck
 
     Dim nrOfRowsToReset As Integer
     ''' <summary>
-    ''' Tx and CBR are re-sized to the table's row count after each bulk insert.
+    ''' Tx and CBR: the rows' colour states (PreviousErrorArrayRowColored, …PrevState), re-sized to the table's row count after each bulk insert.
     ''' </summary>
     Dim Tx() As Byte
     Dim CBR() As Byte
@@ -344,8 +344,8 @@ SharedVars.MyAlterParameter, SharedVars.extern_UserName,
 
             ' ReDim without Preserve clears both arrays and sizes them to one entry per table row.
             ' With no rows, this gives empty arrays.
-            ReDim Tx(CurrentTable.Rows.Count - 1)
-            ReDim CBR(CurrentTable.Rows.Count - 1)
+            ReDim PreviousErrorArrayRowColored(CurrentTable.Rows.Count - 1)
+            ReDim PreviousErrorArrayRowColoredPrevState(CurrentTable.Rows.Count - 1)
 
             CurrentTableGrid.Enabled = True
             CurrentTableGrid.Visible = True
