@@ -1,0 +1,77 @@
+Imports System.IO
+Imports Xunit
+
+' The calibration editor's (024) other formats: Intel HEX out, and CDF-X and ECSX out and imported back.
+<Collection("DalmeTra")>
+Public Class DalmeTraFormatTests
+
+    Public Sub New(ByVal start As DalmeTraStart)
+    End Sub
+
+    Private Shared Sub Save(ByVal file As String)
+        Dim cancelled As Boolean
+        Assert.Equal({}, DalmeTraDevice.Answered(Sub() App.Calibration.CalibrationGridHelper.SaveCalibrationTableToFile(0, Path.GetFullPath(file), False, cancelled)))
+    End Sub
+
+    <Fact>
+    Public Sub AnElfDevicesCalibrationSavesAsIntelHex()
+        DalmeTraDevice.UseCalibrationDevice(checksum:=True, elf:=True)
+        File.WriteAllText("MAP.TAB", "1 2 3 4 5 6 7 8 9 10 11 12 2 14 0 0" & vbCrLf)
+        DalmeTraDevice.Opened("MAP.TAB")
+        Save("OUT.HEX")
+        ' One data record of the 16 bytes at 0x1000, then the end record.
+        Assert.Equal({":101000000102030405060708090A0B0C020E000082", ":00000001FF"}, File.ReadAllLines("OUT.HEX"))
+    End Sub
+
+    <Fact>
+    Public Sub ACdfxSavedChangedAndImportedChangesTheValues()
+        DalmeTraDevice.UseCalibrationDevice()
+        File.WriteAllText("MAP.TAB", "1 2 3 4 5 6 7 8 9 10 11 12 13 14 15 16" & vbCrLf)
+        DalmeTraDevice.Opened("MAP.TAB")
+        Save("OUT.CDFX")
+        ' K1 (0x0201 = 513) becomes 1000, the map's first breakpoint 3 becomes 30 and its last value 13 becomes 99.
+        Dim text As String = File.ReadAllText("OUT.CDFX")
+        Assert.Contains("<V>513</V>", text)
+        Dim changed As String = text.Replace("<V>513</V>", "<V>1000</V>").Replace("<V>3</V>", "<V>30</V>").Replace("<V>13</V>", "<V>99</V>")
+        File.WriteAllText("IN.CDFX", changed)
+        AppState.CalibrationGlobals.CalibrationMenus(0).ImportValues(TalvaLor.Calibration.KeyFieldEnum.FactoryName, "|CDFX|", Path.GetFullPath("IN.CDFX"))
+        Dim table As Byte() = AppState.CalibrationGlobals.Calibrations(0).Tabella_array_0based
+        Assert.Equal(New Byte() {&HE8, 3, 30, 4, 5, 6, 7, 8, 9, 10, 11, 12, 99}, table.Take(13).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub AnEcsxExportedChangedAndImportedChangesTheValues()
+        DalmeTraDevice.UseCalibrationDevice()
+        File.WriteAllText("MAP.TAB", "1 2 3 4 5 6 7 8 9 10 11 12 13 14 15 16" & vbCrLf)
+        DalmeTraDevice.Opened("MAP.TAB")
+        ' The print form's XML export (no XSLT template here).
+        ReportOutput.PrintModule.ExportXml(0, Path.GetFullPath("OUT.ECSX"), "", False, False, True, False, True, True, True, False, {"", "", ""}, -1, Nothing, False, False)
+        Dim text As String = File.ReadAllText("OUT.ECSX")
+        Assert.Contains("<Values>11;12;13</Values>", text)
+        ' The map's last value 13 becomes 99 and its first breakpoint 3 becomes 1.
+        File.WriteAllText("IN.ECSX", text.Replace("<Values>11;12;13</Values>", "<Values>11;12;99</Values>").Replace("<Values>3;4;5</Values>", "<Values>1;4;5</Values>"))
+        AppState.CalibrationGlobals.CalibrationMenus(0).ImportValues(TalvaLor.Calibration.KeyFieldEnum.FactoryName, "|ECSX|", Path.GetFullPath("IN.ECSX"))
+        Assert.Equal(New Byte() {1, 4, 5, 6, 7, 8, 9, 10, 11, 12, 99}, AppState.CalibrationGlobals.Calibrations(0).Tabella_array_0based.Skip(2).Take(11).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub ThePrintFormOffersTheGroupOfTheMapSelected()
+        DalmeTraDevice.UseCalibrationDevice()
+        File.WriteAllText("MAP.TAB", "1 2 3 4 5 6 7 8 9 10 11 12 13 14 15 16" & vbCrLf)
+        DalmeTraDevice.Opened("MAP.TAB")
+        Dim tree As DevComponents.AdvTree.AdvTree = AppState.CalibrationGlobals.CalibrationMenus(0).ElencoGruppiEOggettiTreeDEV
+        Dim all As New List(Of DevComponents.AdvTree.Node)
+        Dim walk As Action(Of DevComponents.AdvTree.NodeCollection) = Sub(nodes)
+                                                                        For Each node As DevComponents.AdvTree.Node In nodes
+                                                                            all.Add(node)
+                                                                            walk(node.Nodes)
+                                                                        Next
+                                                                    End Sub
+        walk(tree.Nodes)
+        tree.SelectedNode = all.Last(Function(n) n.Cells.Count > 0 AndAlso n.Cells(0).Text.StartsWith("M1"))
+        Using form As New PrintSetup.PrintSetupForm
+            form.LoadGroups(0)
+            Assert.Equal("Group", form.gruppi.Text)
+        End Using
+    End Sub
+End Class
