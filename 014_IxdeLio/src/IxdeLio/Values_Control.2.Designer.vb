@@ -73,7 +73,7 @@ Partial Class Values_Control
         tmpPropertyItems.Add(0, New propertyItem("FactoryName", GetLangItem("frmDeviceEditor", "LABEL_CH_FACTORYNAME", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not ModalitaAvanzata, True, ValuesBar.EnabledControlForeColor))
         tmpPropertyItems.Add(30, New propertyItem("Type", GetLangItem("frmDeviceEditor", "LABEL_C_TYPE", Nothing), PROPERTYCONTROL_ITEMTYPE.COMBOBOX, Nothing, Nothing, TypeNameList, True, True))
         tmpPropertyItems.Add(31, New propertyItem("SubType", GetLangItem("frmDeviceEditor", "LABEL_C_SUBTYPE", Nothing), PROPERTYCONTROL_ITEMTYPE.COMBOBOX, Nothing, Nothing, SubTypeNameList, True, True))
-        tmpPropertyItems.Add(1, New propertyItem("Address", GetLangItem("frmDeviceEditor", "LABEL_CH_ADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, ModalitaAvanzata, ValuesBar.EnabledControlForeColor))
+        tmpPropertyItems.Add(1, New propertyItem("Address", GetLangItem("frmDeviceEditor", "LABEL_CH_ADDRESS", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, False, ModalitaAvanzata, ValuesBar.EnabledControlForeColor))
         Dim nBitMin As Double = 0
         Dim nBitMax As Double = 7
         tmpPropertyItems.Add(3, New propertyItem("OffsetByte", GetLangItem("frmDeviceEditor", "LABEL_C_OFFSETBYTE", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, Not ModalitaAvanzata, True, ValuesBar.EnabledControlForeColor, , , 0, &H7FFFFFFF))
@@ -123,10 +123,10 @@ Partial Class Values_Control
 
         tmpPropertyItems.Add(20, New propertyItem("Var_ScalingOrFormulaID", GetLangItem("frmDeviceEditor", "LABEL_CH_SCALINGID", Nothing), PROPERTYCONTROL_ITEMTYPE.CUSTOM, customScalingOrFormula, Nothing, Nothing, True, True))
 
-        tmpPropertyItems.Add(21, New propertyItem("Var_Min", GetLangItem("frmDeviceEditor", "LABEL_CH_MINVAL", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, True, ValuesBar.EnabledControlForeColor))
+        tmpPropertyItems.Add(21, New propertyItem("Var_Min", GetLangItem("frmDeviceEditor", "LABEL_CH_MINVAL", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, False, True, ValuesBar.EnabledControlForeColor))
         tmpPropertyItems.Add(22, New propertyItem("Var_MinEdit", GetLangItem("frmDeviceEditor", "LABEL_CH_MINCUST", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, True, True))
         tmpPropertyItems.Add(25, New propertyItem("Var_MaxEdit", GetLangItem("frmDeviceEditor", "LABEL_CH_MAXCUST", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, True, True))
-        tmpPropertyItems.Add(26, New propertyItem("Var_Max", GetLangItem("frmDeviceEditor", "LABEL_CH_MAXVAL", Nothing), PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX, Nothing, Nothing, Nothing, False, True, ValuesBar.EnabledControlForeColor))
+        tmpPropertyItems.Add(26, New propertyItem("Var_Max", GetLangItem("frmDeviceEditor", "LABEL_CH_MAXVAL", Nothing), PROPERTYCONTROL_ITEMTYPE.TEXT, Nothing, Nothing, Nothing, False, True, ValuesBar.EnabledControlForeColor))
 
         tmpPropertyGroups.Add(2, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_ENGPROPERTYGROUP", Nothing), tmpPropertyItems, True, True))
         '------------------ tab eventi

@@ -77,7 +77,6 @@ Partial Public Class FrmELFSymbolsCheck
         elfcheckgrid.Enabled = False
         elfcheckgrid.AutoGenerateColumns = False
 
-        elfcheckgrid.DataSource = bindingSource
         elfcheckgrid.Columns.Clear()
 
         ' Only visible columns get a DisplayIndex, and ColPosition counts them, so the visible
@@ -198,6 +197,8 @@ Partial Public Class FrmELFSymbolsCheck
             ColPosition = ColPosition + 1
         End If
 
+        ' Bound once its columns stand: Mono reads a column's cells from the rows only when it is there at binding.
+        elfcheckgrid.DataSource = bindingSource
         elfcheckgrid.Refresh()
         elfcheckgrid.Enabled = True
         elfcheckgrid = Nothing
