@@ -20,7 +20,7 @@ Public Class IxdeLioEditorSaveTests
     End Sub
 
     ''' <summary>Member name (field or property) of target, an object or, for the editor's modules, their type name.</summary>
-    Private Function Member(ByVal target As Object, ByVal name As String) As Object
+    Friend Function Member(ByVal target As Object, ByVal name As String) As Object
         Dim owner As Type = If(TypeOf target Is String, editor.GetType(CStr(target)), target.GetType())
         Dim instance As Object = If(TypeOf target Is String, Nothing, target)
         Dim field As FieldInfo = owner.GetField(name, AnyMember)
@@ -52,7 +52,7 @@ Public Class IxdeLioEditorSaveTests
     End Sub
 
     ''' <summary>The editor's start (EditorStart) up to its window on device name, the device list's server object in this process.</summary>
-    Private Function OpenWindow(ByVal name As String) As Form
+    Friend Function OpenWindow(ByVal name As String) As Form
         editor = Assembly.LoadFrom(Path.Combine(Root, "Bin", "IxdeLio2.exe"))
         Dim vars As Object = Member("IxdeLio.Generico", "SharedVars")
         SetMember("IxdeLio.Generico", "ApplicationLevelSettingsObj", New CalneZa.ECTGPSettings(Environment.SpecialFolder.ApplicationData, "IxdeLio"))

@@ -13,26 +13,35 @@ Public Class IxdeLioElfCheckTests
         Me.data = data
     End Sub
 
-    <Fact>
-    Public Sub AChannelWhoseAddressDiffersFromTheElfsFailsValidation()
-        ' The ELF, built by gcc, in the devices' ELF folder under the name the device gives it.
+    ''' <summary>
+    ''' Device name made by /CREATE, its ELF (built by gcc into the devices' ELF folder as elfName.ELF) named in its ELFData,
+    ''' and its channel counter at 4 past counter's ELF address; returns that ELF address.
+    ''' </summary>
+    Private Function ElfDevice(ByVal name As String, ByVal elfName As String, ByVal canId As Integer) As UInteger
         Dim dir As String = Path.Combine(data.DataDir, "DEVICE", "ELF")
         Directory.CreateDirectory(dir)
         File.WriteAllText(Path.Combine(dir, "ecu.c"), "unsigned int counter = 7;" & vbLf & "void _start(void) { for (;;) counter++; }" & vbLf)
-        Dim gcc As Process = Process.Start(New ProcessStartInfo("gcc", "-m32 -g -gdwarf-4 -nostdlib -static -o GEAR.ELF ecu.c") With {.WorkingDirectory = dir, .UseShellExecute = False})
+        Dim gcc As Process = Process.Start(New ProcessStartInfo("gcc", "-m32 -g -gdwarf-4 -nostdlib -static -o " & elfName & ".ELF ecu.c") With {.WorkingDirectory = dir, .UseShellExecute = False})
         gcc.WaitForExit()
         Assert.Equal(0, gcc.ExitCode)
-        Dim nm As Process = Process.Start(New ProcessStartInfo("nm", "GEAR.ELF") With {.WorkingDirectory = dir, .UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim nm As Process = Process.Start(New ProcessStartInfo("nm", elfName & ".ELF") With {.WorkingDirectory = dir, .UseShellExecute = False, .RedirectStandardOutput = True})
         Dim counter As UInteger = nm.StandardOutput.ReadToEnd().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(l) l.Split(" "c)).Where(Function(f) f(2) = "counter").Select(Function(f) Convert.ToUInt32(f(0), 16)).Single()
 
-        Assert.Equal(0, data.Run("/CREATE GEARCTL 9"))
+        Assert.Equal(0, data.Run("/CREATE " & name & " " & canId))
         Dim device As New DataSet
-        device.ReadXml(data.DeviceFile("GEARCTL"), XmlReadMode.ReadSchema)
-        device.Tables("ELFData").Rows(0)("ELFName") = "GEAR"
+        device.ReadXml(data.DeviceFile(name), XmlReadMode.ReadSchema)
+        device.Tables("ELFData").Rows(0)("ELFName") = elfName
+        device.Tables("ELFData").Rows(0)("AutomaticValidation") = True
         device.Tables("Channels").Rows.Add(device.Tables("Channels").NewRow())
         device.Tables("Channels").Rows(0)("FactoryName") = "counter"
         device.Tables("Channels").Rows(0)("Address") = "0x" & Hex(counter + 4UI)
-        device.WriteXml(data.DeviceFile("GEARCTL"), XmlWriteMode.WriteSchema)
+        device.WriteXml(data.DeviceFile(name), XmlWriteMode.WriteSchema)
+        Return counter
+    End Function
+
+    <Fact>
+    Public Sub AChannelWhoseAddressDiffersFromTheElfsFailsValidation()
+        Dim counter As UInteger = ElfDevice("GEARCTL", "GEAR", 9)
         Dim vars As New IxdeLioSharedVariablesClass With {.SlaveMode = True, .ECTDevicesXMLClassObj = New EvmeLor,
             .MyRemotableDatabaseManagementInterfaceObj = New RemoteDeviceManagementTypeLib.RemoteDeviceManagementTypeLibClass()}
         vars.ECTDevicesXMLClassObj.LoadDeviceListDataTableFromFileAndAddMultiDevice(vars.MyRemotableDatabaseManagementInterfaceObj, Nothing, vars.MyAlterParameter, "test", False, False, False)
@@ -44,5 +53,22 @@ Public Class IxdeLioElfCheckTests
             gear.DeviceDataSet.Tables("Channels").Rows(0)("Address") = "0x" & Hex(counter)
             Assert.True(ECTDeviceValidationModule.SimpleDatabaseValidation(vars, gear, New IxdeLio.ElfClass, False, False, readElfOk))
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheEditorsElfValidationReadsTheElfAndSetsAChannelToItsElfAddress()
+        Dim counter As UInteger = ElfDevice("SPARK", "SPARKFW", 3)
+        ' The window's load validates the device against its ELF (message 64 answered).
+        Dim editor As New IxdeLioEditorSaveTests(data)
+        MainMenuStart.AnswerNextDialog("Yes")
+        Dim window As Form = editor.OpenWindow("SPARK")
+        ' The ELF read from the data folder's path fills the editor's ELF (the ELF variable list's source) ...
+        Dim elf As Object = editor.Member("IxdeLio.DeviceModule", "ElfClassObject")
+        Assert.True(CBool(elf.VariableMap.ContainsKey("counter")))
+        ' ... and the channel takes counter's ELF address.
+        Dim device As DataSet = CType(editor.Member("IxdeLio.DeviceModule", "DeviceDataSet"), DataSet)
+        Assert.Equal(counter, Convert.ToUInt32(CStr(device.Tables("Channels").Select("FactoryName = 'counter'").Single()("Address")), 16))
+        ' Closed unsaved (Close would ask to save the validated device).
+        window.Dispose()
     End Sub
 End Class
