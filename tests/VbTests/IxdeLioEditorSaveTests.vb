@@ -167,4 +167,23 @@ Public Class IxdeLioEditorSaveTests
         saved.ReadXml(data.DeviceFile("LOGGER"), XmlReadMode.InferSchema)
         Assert.Equal(1, saved.Tables("TabDatalogger").Rows.Count)
     End Sub
+
+    <Fact>
+    Public Sub ACurveAddedInExpertModeIsSaved()
+        Assert.Equal(0, data.Run("/CREATE CURVES 7"))
+        Dim window As Form = OpenWindow("CURVES")
+        ' The arrays' Add shows in expert mode; the new curve's name typed in its grid row.
+        Dim curves As Object = CallModule("IxdeLio.EditorPages", "GetCalibrationCurvesControl")
+        Dim add As ToolStripItem = CType(Member(curves, "Array_Navigator_Aggiungi"), ToolStripItem)
+        Assert.False(add.Available)
+        CType(Member(window, "ExpertMode"), ToolStripItem).PerformClick()
+        Assert.True(add.Available)
+        add.PerformClick()
+        CType(Member(curves, "ARRAY_ALL"), DataGridView).Rows(0).Cells("FactoryName").Value = "CURVE1"
+        CType(Member(window, "salvaToolStripMenuItem"), ToolStripItem).PerformClick()
+        window.Close()
+        Dim saved As New DataSet
+        saved.ReadXml(data.DeviceFile("CURVES"), XmlReadMode.InferSchema)
+        Assert.Equal("CURVE1", saved.Tables("CalibrationCurves").Rows.Cast(Of DataRow).Single(Function(r) Not r.IsNull("FactoryName"))("FactoryName"))
+    End Sub
 End Class

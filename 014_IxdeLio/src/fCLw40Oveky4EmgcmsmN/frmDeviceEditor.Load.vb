@@ -263,7 +263,11 @@ Partial Friend Class frmDeviceEditor
     Private Sub ApplyExpertModeToGrids()
     End Sub
 
+    ''' <summary>The array panels (shared axes, curves, maps, cuboids) add records in expert mode.</summary>
     Private Sub ApplyExpertModeToTables()
+        For Each pannello As IxdeLio.ArrayContainerControl In {GetCalibrationSharedAxesControl(), GetCalibrationCurvesControl(), GetCalibrationMapsControl(), GetCalibrationCuboidsControl()}
+            pannello.Array_Navigator_Aggiungi.Visible = ExpertModeActive
+        Next
     End Sub
 
     ' ---- the general page's helpers ----
