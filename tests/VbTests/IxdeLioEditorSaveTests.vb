@@ -169,21 +169,25 @@ Public Class IxdeLioEditorSaveTests
     End Sub
 
     <Fact>
-    Public Sub ACurveAddedInExpertModeIsSaved()
-        Assert.Equal(0, data.Run("/CREATE CURVES 7"))
-        Dim window As Form = OpenWindow("CURVES")
-        ' The arrays' Add shows in expert mode; the new curve's name typed in its grid row.
-        Dim curves As Object = CallModule("IxdeLio.EditorPages", "GetCalibrationCurvesControl")
-        Dim add As ToolStripItem = CType(Member(curves, "Array_Navigator_Aggiungi"), ToolStripItem)
+    Public Sub AMapAddedInExpertModeIsSavedWithItsBreakpoints()
+        Assert.Equal(0, data.Run("/CREATE MAPS 7"))
+        Dim window As Form = OpenWindow("MAPS")
+        ' The arrays' Add shows in expert mode; the new map's name and breakpoints typed in its grid row.
+        Dim maps As Object = CallModule("IxdeLio.EditorPages", "GetCalibrationMapsControl")
+        Dim add As ToolStripItem = CType(Member(maps, "Array_Navigator_Aggiungi"), ToolStripItem)
         Assert.False(add.Available)
         CType(Member(window, "ExpertMode"), ToolStripItem).PerformClick()
         Assert.True(add.Available)
         add.PerformClick()
-        CType(Member(curves, "ARRAY_ALL"), DataGridView).Rows(0).Cells("FactoryName").Value = "CURVE1"
+        Dim row As DataGridViewRow = CType(Member(maps, "ARRAY_ALL"), DataGridView).Rows(0)
+        row.Cells("FactoryName").Value = "MAP1"
+        row.Cells("BreakPoint1_Count").Value = 8
+        row.Cells("BreakPoint2_Max").Value = 6000
         CType(Member(window, "salvaToolStripMenuItem"), ToolStripItem).PerformClick()
         window.Close()
         Dim saved As New DataSet
-        saved.ReadXml(data.DeviceFile("CURVES"), XmlReadMode.InferSchema)
-        Assert.Equal("CURVE1", saved.Tables("CalibrationCurves").Rows.Cast(Of DataRow).Single(Function(r) Not r.IsNull("FactoryName"))("FactoryName"))
+        saved.ReadXml(data.DeviceFile("MAPS"), XmlReadMode.InferSchema)
+        Dim map As DataRow = saved.Tables("CalibrationMaps").Select("FactoryName = 'MAP1'").Single()
+        Assert.Equal({"8", "6000"}, {map("BreakPoint1_Count"), map("BreakPoint2_Max")})
     End Sub
 End Class
