@@ -242,6 +242,7 @@ Partial Public Class ChannelsControl
         NewGroups.Add(7, New propertyGroup(GetLangItem("frmDeviceEditor", "LABEL_CH_NOTESGROUP", Nothing), NOTESGroupItemsDictionary))
 
         ChannelsBar.AddGroups(NewGroups)
+        BarGroups = NewGroups
 
         ' Attached only after AddGroups. Events the bar raises while it is being populated do not
         ' reach EditorIsChanging.

@@ -189,6 +189,26 @@ Partial Public Class ChannelsControl
         ChannelsNavigator.BindingSource.Position = indice
         If ricarica Then ChannelsNavigator.BindingSource.ResetCurrentItem()
         If indice < CHANNELS_ALL.Rows.Count AndAlso CHANNELS_ALL.Columns.Count > 0 Then CHANNELS_ALL.CurrentCell = CHANNELS_ALL.Rows(indice).Cells(CHANNELS_ALL.FirstDisplayedScrollingColumnIndex)
+        MostraCanaleSullaBarra(CType(ChannelsNavigator.BindingSource.Current, DataRowView).Row)
+    End Sub
+
+    ''' <summary>The bar's groups, as built by the constructor.</summary>
+    Private BarGroups As Dictionary(Of Integer, ValnoTix.Types.propertyGroup)
+
+    ''' <summary>The current channel's fields shown on the bar: each text, label and check box item from the row's column of its name.</summary>
+    Private Sub MostraCanaleSullaBarra(ByVal riga As DataRow)
+        If BarGroups Is Nothing Then Exit Sub
+        For Each gruppo As ValnoTix.Types.propertyGroup In BarGroups.Values
+            For Each item As KeyValuePair(Of Integer, ValnoTix.Types.propertyItem) In gruppo.ItemDictionary
+                If Not riga.Table.Columns.Contains(item.Value.Name) Then Continue For
+                Select Case item.Value.PropertyItemType
+                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.TEXT, ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.LABEL
+                        ChannelsBar.ChangeItem(item.Key, Nothing, StringaNonNull(riga, item.Value.Name))
+                    Case ValnoTix.Types.PROPERTYCONTROL_ITEMTYPE.TRUEFALSECHECKBOX
+                        ChannelsBar.ChangeItem(item.Key, Nothing, Not IsDBNull(riga(item.Value.Name)) AndAlso CBool(riga(item.Value.Name)))
+                End Select
+            Next
+        Next
     End Sub
 
     ''' <summary>Suspends (True) or restores the grid's and navigator's change events; gives back whether they were suspended.</summary>

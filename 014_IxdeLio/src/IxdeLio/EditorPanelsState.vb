@@ -18,7 +18,7 @@ Namespace IxdeLio
 Partial Class ChannelsControl
     Private AUTOMATICVALIDATIONENABLED As Boolean
     Private Modifica_Bloccata As Boolean
-    Private bindingEnabled As Boolean
+    Private bindingEnabled As Boolean = True
 End Class
 End Namespace
 
