@@ -190,4 +190,25 @@ Public Class IxdeLioEditorSaveTests
         Dim map As DataRow = saved.Tables("CalibrationMaps").Select("FactoryName = 'MAP1'").Single()
         Assert.Equal({"8", "6000"}, {map("BreakPoint1_Count"), map("BreakPoint2_Max")})
     End Sub
+
+    <Fact>
+    Public Sub TheChannelsBarShowsTheChannelChosenInTheList()
+        Assert.Equal(0, data.Run("/CREATE PUMP 9"))
+        Dim window As Form = OpenWindow("PUMP")
+        CType(Member(window, "MainTabs"), TabControl).SelectedTab = CType(Member(window, "TabPageChannels"), TabPage)
+        Application.DoEvents()
+        Dim channels As Object = CallModule("IxdeLio.EditorPages", "GetChannelsControl")
+        MainMenuStart.AnswerNextDialog("2")
+        CType(Member(channels, "ChannelsNavigator_AddNewItem"), ToolStripItem).PerformClick()
+        Dim grid As DataGridView = CType(Member(channels, "CHANNELS_ALL"), DataGridView)
+        grid.Rows(0).Cells("FactoryName").Value = "RPM"
+        grid.Rows(1).Cells("FactoryName").Value = "TPS"
+        ' Moving in the list shows the chosen channel's name on the bar (item 0).
+        For Each name As String In {"RPM", "TPS", "RPM"}
+            grid.CurrentCell = grid.Rows(If(name = "RPM", 0, 1)).Cells("FactoryName")
+            Assert.Equal(name, Member(channels, "ChannelsBar").GetItemvalue(0))
+        Next
+        CType(Member(window, "salvaToolStripMenuItem"), ToolStripItem).PerformClick()
+        window.Close()
+    End Sub
 End Class
