@@ -54,12 +54,13 @@ public class A2lGeneratorTests
         var ds = new DataSet();
         ds.ReadXml(device, XmlReadMode.ReadSchema);
         var axes = ds.Tables["CalibrationSharedAxes"];
-        foreach (var column in new[] { "Address", "CalibrationTypeID", "BreakPoint1_ScalingID", "BreakPoint1_Format" })
-            axes.Columns.Add(column);
-        axes.Columns.Add("Type", typeof(int));
-        axes.Columns.Add("NByte", typeof(int));
-        axes.Columns.Add("BreakPoint1_Count", typeof(int));
-        axes.Rows.Add("axis_rpm", "5000", "MAIN", "SPEED", "0", 60, 5, 5);
+        var axis = axes.NewRow();
+        // Each field its empty value, as the device editor fills a new record; then the axis's own.
+        foreach (DataColumn column in axes.Columns)
+            axis[column] = column.DataType == typeof(string) ? "" : column.DataType == typeof(bool) ? (object)false : Convert.ChangeType(0, column.DataType);
+        foreach (var field in new (string, object)[] { ("FactoryName", "axis_rpm"), ("Address", "5000"), ("CalibrationTypeID", "MAIN"), ("BreakPoint1_ScalingID", "SPEED"), ("BreakPoint1_Format", "0"), ("Type", 60), ("NByte", 5), ("BreakPoint1_Count", 5), ("Exportable", true) })
+            axis[field.Item1] = field.Item2;
+        axes.Rows.Add(axis);
         ds.WriteXml(device, XmlWriteMode.WriteSchema);
         string a2l = Path.ChangeExtension(device, ".a2l");
 

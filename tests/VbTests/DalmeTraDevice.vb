@@ -35,7 +35,7 @@ Public Module DalmeTraDevice
         ' The other kinds of calibration object, none of them in this table.
         For Each kind As String In {"CalibrationLimits", "CalibrationCurves", "CalibrationSharedAxes", "CalibrationCuboids"}
             If Not device.Tables.Contains(kind) Then device.Tables.Add(kind)
-            device.Tables(kind).Columns.Add("CalibrationTypeID")
+            If Not device.Tables(kind).Columns.Contains("CalibrationTypeID") Then device.Tables(kind).Columns.Add("CalibrationTypeID")
         Next
         Directory.CreateDirectory(Path.Combine("DEVICE", "ENGINE.DEV"))
         device.WriteXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
