@@ -8,6 +8,23 @@ Public Module DalmeTraDevice
     ''' constant at its start, then a 2 x 3 map of bytes (its 3 and 2 breakpoints, then its values), and
     ''' with checksum a 16-bit XOR checksum in its last two bytes; square: a 3 x 3 map in an 18-byte table; elf: the device of an ELF file.</summary>
     Public Sub UseCalibrationDevice(Optional ByVal checksum As Boolean = False, Optional ByVal square As Boolean = False, Optional ByVal elf As Boolean = False)
+        WriteCalibrationDevice(checksum, square, elf)
+        CalibrationEditor.ApplicationModule.SharedData.LoadDeviceList(Nothing, Nothing, CalibrationEditor.ApplicationModule.CurrentAlterDevice, "TEST", False, False, False)
+        ' As the window's opening leaves them: type 1 (main calibration), no notes, no table yet.
+        For window As Integer = 0 To 1
+            With AppState.CalibrationGlobals.Calibrations(window)
+                .Device_selezionato_fullPathDeviceName = .CalibECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(0)
+                .BasicCalibrationInfo.TabelType = 0
+                .BasicCalibrationInfo.num_bytes_tabella = 0
+                .Requested_Calibration_Type_assignment = 1
+                .default_Calibration_Type = 1
+                .Notes = ""
+            End With
+        Next
+    End Sub
+
+    ''' <summary>The device of UseCalibrationDevice, written to DEVICE\ENGINE.DEV\ENGINE.XML.</summary>
+    Public Sub WriteCalibrationDevice(Optional ByVal checksum As Boolean = False, Optional ByVal square As Boolean = False, Optional ByVal elf As Boolean = False)
         Dim device As New DataSet
         device.ReadXml(Path.Combine("Templates", "template.XML"))
         device.Tables("CalibrationScalings").Rows(0)("Type") = 1
@@ -41,18 +58,6 @@ Public Module DalmeTraDevice
         device.WriteXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
         ' Devices are read through a cache keyed on the file's time to the second: each kind its own.
         File.SetLastWriteTime(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), New Date(2026, 1, 1).AddSeconds(If(checksum, 1, If(square, 2, If(elf, 3, 0)))))
-        CalibrationEditor.ApplicationModule.SharedData.LoadDeviceList(Nothing, Nothing, CalibrationEditor.ApplicationModule.CurrentAlterDevice, "TEST", False, False, False)
-        ' As the window's opening leaves them: type 1 (main calibration), no notes, no table yet.
-        For window As Integer = 0 To 1
-            With AppState.CalibrationGlobals.Calibrations(window)
-                .Device_selezionato_fullPathDeviceName = .CalibECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(0)
-                .BasicCalibrationInfo.TabelType = 0
-                .BasicCalibrationInfo.num_bytes_tabella = 0
-                .Requested_Calibration_Type_assignment = 1
-                .default_Calibration_Type = 1
-                .Notes = ""
-            End With
-        Next
     End Sub
 
     Private Sub AddRow(ByVal data As DataSet, ByVal table As String, ByVal ParamArray values As String())

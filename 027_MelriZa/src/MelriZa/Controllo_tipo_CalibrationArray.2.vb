@@ -165,8 +165,8 @@ Partial Public Class Controllo_tipo_CalibrationArray
         ' If the grid is hidden, the server is unreachable or the start address is invalid, the
         ' function exits with False and the state stays at WAIT_NUM_COL_GRIDS.
         If Stability = ECTConst.ArrayStabilitylevels.WAIT_NUM_COL_GRIDS And FormStates(_currentIndex).Base.IndirizzoAssolutoInizioTabSelezionata.IsOK Then
-            If IsGridVisible And AppContext.AppContext.Devices(0).ECTCommObj.SCO_ServerIsAccessible() Then
-                AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).StaticTableStartAddress = AppContext.AppContext.Devices(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(IsGridVisible, FormStates(_currentIndex).Base.Devicename, True, True)
+            If MelriZaCommonModule.IsGridVisible And AppContext.AppContext.Devices(0).ECTCommObj.SCO_ServerIsAccessible() Then
+                AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).StaticTableStartAddress = AppContext.AppContext.Devices(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(MelriZaCommonModule.IsGridVisible, FormStates(_currentIndex).Base.Devicename, True, True)
 
                 If AppContext.AppContext.Devices(0).ECTCommObj.DevIDVAR(FormStates(_currentIndex).Base.Devicename).StaticTableStartAddress.IsOK Then
                     Dim bk As Boolean
@@ -630,9 +630,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
                         SetAnimationRequested(animation_requested)
 
                         If FormStates(_currentIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, FormStates(_currentIndex).Base.DeviceCompleFileName_full, AppContext.AppContext.DeviceCatalog) Then
-                            FormStates(_currentIndex).ReferenceChannel_BP1.InitAsChannel(Wk, FormStates(_currentIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(FormStates(_currentIndex).update_controllo_da_vettore_DbDeviceDiverso.FullPathDatabaseName), FormStates(_currentIndex).Base.ElfOriented, IsGridVisible)
+                            FormStates(_currentIndex).ReferenceChannel_BP1.InitAsChannel(Wk, FormStates(_currentIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(FormStates(_currentIndex).update_controllo_da_vettore_DbDeviceDiverso.FullPathDatabaseName), FormStates(_currentIndex).Base.ElfOriented, MelriZaCommonModule.IsGridVisible)
 
-                            FormStates(_currentIndex).ReferenceChannel_BP2.InitAsChannel(reference_baskup, FormStates(_currentIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(FormStates(_currentIndex).update_controllo_da_vettore_DbDeviceDiverso.FullPathDatabaseName), FormStates(_currentIndex).Base.ElfOriented, IsGridVisible)
+                            FormStates(_currentIndex).ReferenceChannel_BP2.InitAsChannel(reference_baskup, FormStates(_currentIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(FormStates(_currentIndex).update_controllo_da_vettore_DbDeviceDiverso.FullPathDatabaseName), FormStates(_currentIndex).Base.ElfOriented, MelriZaCommonModule.IsGridVisible)
                         End If
 
                     Else
@@ -652,7 +652,7 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
                         FormStates(_currentIndex).ReferenceChannel_BP1 = New OnTheFlyChannel(AppContext.AppContext.Devices(0).ECTCommObj)
                         If FormStates(_currentIndex).setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, FormStates(_currentIndex).Base.DeviceCompleFileName_full, AppContext.AppContext.DeviceCatalog) Then
-                            FormStates(_currentIndex).ReferenceChannel_BP1.InitAsChannel(Wk, FormStates(_currentIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(FormStates(_currentIndex).update_controllo_da_vettore_DbDeviceDiverso.FullPathDatabaseName), FormStates(_currentIndex).Base.ElfOriented, IsGridVisible)
+                            FormStates(_currentIndex).ReferenceChannel_BP1.InitAsChannel(Wk, FormStates(_currentIndex).update_controllo_da_vettore_DbDeviceDiverso.Dataset, AppContext.AppContext.DeviceCatalog.GetDevice_DeviceKeyWITHMultipleIDFromUnknown(FormStates(_currentIndex).update_controllo_da_vettore_DbDeviceDiverso.FullPathDatabaseName), FormStates(_currentIndex).Base.ElfOriented, MelriZaCommonModule.IsGridVisible)
 
                             FormStates(_currentIndex).ReferenceChannel_BP2 = Nothing
                         End If
