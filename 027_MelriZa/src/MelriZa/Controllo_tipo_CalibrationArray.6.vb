@@ -441,8 +441,8 @@ Namespace MelriZa
         ' is unchanged, the modified colour otherwise. partialModify repaints the header only when
         ' that colour changes.
         If vettore_immutato() Then
-            If m_MdgVettoreCorrente.Vettore_colori(0, 0, 0) <> ECTConst.COLORE_VALORI Then
-                m_MdgVettoreCorrente.Vettore_colori(0, 0, 0) = ECTConst.COLORE_VALORI
+            If VETTORE_VISUALIZZATO.Vettore_colori(0, 0, 0) <> ECTConst.COLORE_VALORI Then
+                VETTORE_VISUALIZZATO.Vettore_colori(0, 0, 0) = ECTConst.COLORE_VALORI
                 partialModify = True
 
             End If
@@ -451,8 +451,8 @@ Namespace MelriZa
             SetToolbarItemEnable(Me.ToolStripVettore.Items("BUTTON08"), False)
             SetToolbarItemEnable(Me.ToolStripVettore.Items("BUTTON09"), False)
         Else
-            If m_MdgVettoreCorrente.Vettore_colori(0, 0, 0) <> ECTConst.COLORE_MODIFICHE_G Then
-                m_MdgVettoreCorrente.Vettore_colori(0, 0, 0) = ECTConst.COLORE_MODIFICHE_G
+            If VETTORE_VISUALIZZATO.Vettore_colori(0, 0, 0) <> ECTConst.COLORE_MODIFICHE_G Then
+                VETTORE_VISUALIZZATO.Vettore_colori(0, 0, 0) = ECTConst.COLORE_MODIFICHE_G
                 partialModify = True
             End If
             SetToolbarItemEnable(Me.ToolStripVettore.Items("BUTTON08"), MelriZaCommonModule.TimerIntervalMs = OperationMode.Connected)
@@ -478,7 +478,7 @@ Namespace MelriZa
 
 
         If partialModify Then
-            SetHeaderBackColor(Grid_New, 0, 0, m_MdgVettoreCorrente.Vettore_colori(0, 0, 0))
+            SetHeaderBackColor(Grid_New, 0, 0, VETTORE_VISUALIZZATO.Vettore_colori(0, 0, 0))
         End If
 
 
@@ -494,7 +494,7 @@ Namespace MelriZa
                 ' QBColor(0) is black, restoring the default text colour. The back colour comes
                 ' from the per-cell entry in Vettore_colori.
                 SetHeaderForeColor(Grid_New, MelriZaCommonModule.FormStates(_currentIndex).Lastr_trovato, MelriZaCommonModule.FormStates(_currentIndex).Lastc_trovato, FormAndControlModule.GetNETColorFromInt(QBColor(0)))
-                SetHeaderBackColor(Grid_New, MelriZaCommonModule.FormStates(_currentIndex).Lastr_trovato, MelriZaCommonModule.FormStates(_currentIndex).Lastc_trovato, m_MdgVettoreCorrente.Vettore_colori(0,
+                SetHeaderBackColor(Grid_New, MelriZaCommonModule.FormStates(_currentIndex).Lastr_trovato, MelriZaCommonModule.FormStates(_currentIndex).Lastc_trovato, VETTORE_VISUALIZZATO.Vettore_colori(0,
                                      MelriZaCommonModule.FormStates(_currentIndex).Lastr_trovato, MelriZaCommonModule.FormStates(_currentIndex).Lastc_trovato))
             End If
         End If

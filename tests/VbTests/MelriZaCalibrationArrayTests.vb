@@ -1,0 +1,114 @@
+Imports System.IO
+Imports Xunit
+Imports App.DeviceStatus
+Imports W7kHE9rWcbWLx9JQ3mTM
+
+' 027 MelriZa, the display program: a page's calibration-array control on a map shows the map
+' read from the ECU (the ECU stand-in's memory image) in its grid and its 3D chart.
+Public Class MelriZaCalibrationArrayTests
+    Implements IDisposable, IClassFixture(Of MelriZaMainWindow)
+
+    Private ReadOnly folder As String
+
+    Public Sub New(ByVal start As MelriZaMainWindow)
+        folder = Path.Combine(start.DataDir, Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Environment.CurrentDirectory = folder
+        ' The language of the texts, as the start reads it (the default, 1).
+        MelriZaCommonModule.OperatorName = "L1"
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ApplicationRuntime.PollingModule.StopCommunication()
+        For i As Integer = 0 To UBound(MelriZaCommonModule.FormStates)
+            If MelriZaCommonModule.FormStates(i).Loaded AndAlso MelriZaCommonModule.ItemControllers(i) IsNot Nothing Then
+                MelriZaCommonModule.ItemControllers(i).Modified = False
+                MelriZaCommonModule.ItemControllers(i).OnFormClosing(Nothing, New FormClosingEventArgs(CloseReason.UserClosing, False))
+            End If
+        Next
+        Environment.CurrentDirectory = Path.GetDirectoryName(folder)
+    End Sub
+
+    <Fact>
+    Public Sub MapShowsItsValuesInTheGridAndThe3dSurface()
+        ' The calibration editor's test device: a 2 x 3 map of bytes in the table at &H1000.
+        Directory.CreateDirectory("Templates")
+        File.Copy(Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "Templates", "template.XML"), Path.Combine("Templates", "template.XML"))
+        DalmeTraDevice.WriteCalibrationDevice()
+        ' Read in blocks of 128 bytes at most, as the display program's devices say.
+        Dim data As New DataSet
+        data.ReadXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"))
+        data.Tables("MemoryMap").Columns.Add("MaxDownloadBuffer", GetType(Integer), "128")
+        data.Tables("CalibrationMaps").Columns.Add("ELFVarType", GetType(Integer), "0")
+        data.WriteXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
+        AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, Nothing, AppContext.AppContext.AlterDeviceMode, "TEST", False, False, False)
+        MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
+        MelriZaCommonModule.ControlCache.Clear()
+        ' The ECU: its static table at &H3000 (the start at address 0); the calibration table: K1,
+        ' the breakpoints 10 20 30 and 1 2, the values 1 to 6.
+        Using image As New FileStream(Path.Combine(Path.GetTempPath(), "EcbClientDLL-ecu.img"), FileMode.OpenOrCreate, FileAccess.Write, FileShare.ReadWrite)
+            image.Write({0, 0, &H30, 0}, 0, 4)
+            image.Seek(&H1000, SeekOrigin.Begin)
+            image.Write({0, 0, 10, 20, 30, 1, 2, 1, 2, 3, 4, 5, 6}, 0, 13)
+        End Using
+        ApplicationRuntime.PollingModule.ConnectToServer(AppContext.AppContext.Devices(0))
+        MelriZaCommonModule.IsGridVisible = AppContext.AppContext.Devices(0).Connected
+        Assert.True(MelriZaCommonModule.IsGridVisible)
+
+        ' A page, and the map added to it as the editor's map item adds it once M1 is picked.
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        page.ShowWindow()
+        ' The main window that holds the page, on screen as the program shows it.
+        page.ContentPanel.FindForm().MdiParent.Show()
+        Dim state As MelriZa.DisplayFormStateClass = MelriZaCommonModule.FormStates(slot)
+        Dim fm As String = "", expert As Boolean
+        Assert.True(state.setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, "ENGINE", AppContext.AppContext.DeviceCatalog))
+        TalvaLor.DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, expert, True, True, state.update_controllo_da_vettore_DbDeviceDiverso.Dataset, state.update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, "ENGINE", fm)
+        state.CalibrationListType = 105
+        state.Base.DeviceCompleFileName_full = "ENGINE"
+        state.Base.Descriptor = "MAIN"
+        state.Base.Calibration1BasedIndex = 1
+        state.Base.DescriptorCategory = 1
+        Dim base, model, device As String
+        base = "" : model = "" : device = ""
+        AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown("ENGINE", base, model, device)
+        Dim id As Integer = CalibrationTools.NextControlId(slot)
+        Dim map As New TalvaLor.CtrlWinClass With {.MyKeyInCollection = CalibrationTools.BuildTimestampedId(slot, id), .windowindex = slot, .ID = id, .tipo = 105}
+        map.DbMis_set(base, model, device)
+        ' The map's place in its table, as the channel picker returns it for a device not read from an ELF.
+        map.VarAddressAndSize.VarSource.Type = CType(1, CalneZa.ECTConst.AddressType)
+        map.VarAddressAndSize.VarSource.FactoryName = "M1"
+        map.VarAddressAndSize.VarSource.CalibrationOffset = 2
+        Assert.True(page.TryLoadCalibration(AppContext.AppContext.MainForm, map, state.update_controllo_da_vettore_DbDeviceDiverso.Dataset.Tables("CalibrationMaps"), state.update_controllo_da_vettore_DbDeviceDiverso.Dataset, fm))
+        map.GridIsVisible = True
+        map.SamplingType = CType(-1, CalneZa.ECTConst.SamplingTypes)
+        map.CtrlAggiornabile = True
+        map.CalibrationArray_First_Run = True
+        map.CalibrationArray_Reset_Layout = True
+        MelriZaCommonModule.ControlCache(slot).Add(map.ID, map)
+        page.BuildControl(map)
+        page.LayoutDisplayControl(True, map, -1, False, True, True)
+        state.FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = True
+        Dim found As Boolean
+        Dim editor As MelriZa.Controllo_tipo_CalibrationArray = page.GetCalibrationArray(map.MyKeyInCollection, found)
+        Assert.True(found)
+
+        ' Loaded as the program loads it, a step a call, then shown in 3D.
+        For tick As Integer = 1 To 5
+            editor.Ricaricami()
+            If editor.Stability = CalneZa.ECTConst.ArrayStabilitylevels.RUNNING Then Exit For
+        Next
+        ' The grid: the first break points over the columns, the second ones on the rows.
+        Assert.Equal({"10", "20", "30"}, editor.Grid_New.Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.HeaderText).ToArray())
+        Assert.Equal({"1", "2", "3", "4", "5", "6"}, editor.Grid_New.Rows.Cast(Of DataGridViewRow).SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell).Select(Function(c) CStr(c.Value))).ToArray())
+
+        ' The 3D view from its toolbar button: a 3 x 2 surface of the values.
+        ' (the click on the button as the tool strip reports it: Mono's PerformClick reports none)
+        GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(editor.ToolStripVettore, {New ToolStripItemClickedEventArgs(editor.ToolStripVettore.Items("BUTTON14"))})
+        Application.DoEvents()
+        Dim surface As Nevron.Chart.NGridSurfaceSeries = CType(editor.Chart3d.Charts(0).Series(0), Nevron.Chart.NGridSurfaceSeries)
+        Assert.Equal({3, 2}, {surface.Data.GridSizeX, surface.Data.GridSizeZ})
+        Assert.Equal({1.0, 6.0}, {surface.Data.GetDoubleValue(0, 0), surface.Data.GetDoubleValue(2, 1)})
+    End Sub
+End Class
