@@ -103,12 +103,13 @@ Public Class MelriZaCalibrationArrayTests
         Assert.Equal({"10", "20", "30"}, editor.Grid_New.Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.HeaderText).ToArray())
         Assert.Equal({"1", "2", "3", "4", "5", "6"}, editor.Grid_New.Rows.Cast(Of DataGridViewRow).SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell).Select(Function(c) CStr(c.Value))).ToArray())
 
-        ' The 3D view from its toolbar button: a 3 x 2 surface of the values.
+        ' The 3D view from its toolbar button: a 3 x 2 surface of the values, on the opened pane.
         ' (the click on the button as the tool strip reports it: Mono's PerformClick reports none)
         GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(editor.ToolStripVettore, {New ToolStripItemClickedEventArgs(editor.ToolStripVettore.Items("BUTTON14"))})
         Application.DoEvents()
         Dim surface As Nevron.Chart.NGridSurfaceSeries = CType(editor.Chart3d.Charts(0).Series(0), Nevron.Chart.NGridSurfaceSeries)
         Assert.Equal({3, 2}, {surface.Data.GridSizeX, surface.Data.GridSizeZ})
         Assert.Equal({1.0, 6.0}, {surface.Data.GetDoubleValue(0, 0), surface.Data.GetDoubleValue(2, 1)})
+        Assert.True(editor.Chart3d.Height > 1)
     End Sub
 End Class

@@ -61,6 +61,8 @@ Partial Public Class Controllo_tipo_CalibrationArray
                     ' order could reopen a hidden pane.
                     SplitGridE3d.Panel2Collapsed = False
                     SplitGridE3d.Panel1Collapsed = Not IsGridVisible()
+                    ' The chart is laid out on the opened pane (Mono sizes a collapsed pane to nothing).
+                    LayoutChart3d(SplitGridE3d, EventArgs.Empty)
                     dd.ThreeDChartIsVisible = True
                 Catch ex As Exception
                     SuperDebugPrint(ex.Message)
