@@ -39,7 +39,9 @@ Public Class MelriZaCalibrationArrayTests
         Dim data As New DataSet
         data.ReadXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"))
         data.Tables("MemoryMap").Columns.Add("MaxDownloadBuffer", GetType(Integer), "128")
-        data.Tables("CalibrationMaps").Columns.Add("ELFVarType", GetType(Integer), "0")
+        For Each mapRow As DataRow In data.Tables("CalibrationMaps").Rows
+            mapRow("ELFVarType") = 0
+        Next
         data.WriteXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
         AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, Nothing, AppContext.AppContext.AlterDeviceMode, "TEST", False, False, False)
         MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
