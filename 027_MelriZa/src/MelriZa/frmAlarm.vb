@@ -16,7 +16,7 @@ Public Class frmAlarm
         Text = AppContext.AppContext.LoadPhrase("frmAlarm", "WINNAME", Nothing)
         FormBorderStyle = FormBorderStyle.FixedDialog
         StartPosition = FormStartPosition.CenterParent
-        ClientSize = New Size(420, 110)
+        ClientSize = New Size(420, 150)
         Dim buttons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .FlowDirection = FlowDirection.RightToLeft, .Height = 34}
         buttons.Controls.AddRange(New Control() {Cancel_Button, OK_Button})
         Controls.AddRange(New Control() {buttons, IntervalUpDown, New Label With {.Dock = DockStyle.Top, .Text = AppContext.AppContext.LoadPhrase("frmAlarm", "INTERVAL", Nothing)}, ConditionTextBox, New Label With {.Dock = DockStyle.Top, .Text = AppContext.AppContext.LoadPhrase("frmAlarm", "CONDITION", Nothing)}})
@@ -25,6 +25,8 @@ Public Class frmAlarm
         Dim manager As AlarmManager = AppContext.AppContext.AlarmManager
         IntervalUpDown.Value = CDec(manager.CheckInterval)
         ConditionTextBox.Text = manager.ConditionText
+        ' The polling reads the trigger's channels while the alarm is being set: an empty one until OK.
+        If manager.alarmTrigger Is Nothing Then manager.alarmTrigger = New TalvaLor.CalculatedChannel(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, AppContext.AppContext.RemoteDeviceManager, ClientHelpers.ClientUtilityModule.DeviceKeyList)
         manager.AlarmIsBeingConfigured = True
         AddHandler OK_Button.Click, AddressOf OK_Button_Click
         AddHandler FormClosed, Sub() manager.AlarmIsBeingConfigured = False
