@@ -97,9 +97,9 @@ Public Class LoggerSessionClass
         End Try
     End Function
 
+    ' The parts stay: the log's stop, which follows its save, closes the current part's writers.
     Public Sub Dispose() Implements IDisposable.Dispose
         FlushThemAll()
-        SessionParts.Clear()
     End Sub
 End Class
 End Namespace
