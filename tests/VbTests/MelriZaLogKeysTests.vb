@@ -6,12 +6,22 @@ Public Class MelriZaLogKeysTests
     Implements IClassFixture(Of MelriZaMainWindow)
 
     Public Sub New(ByVal start As MelriZaMainWindow)
+        Environment.CurrentDirectory = IO.Directory.CreateDirectory(IO.Path.Combine(start.DataDir, Guid.NewGuid().ToString("N"))).FullName
         AppContext.AppContext.ExportDataWindowEnabled = True
+        MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
+        MelriZaCommonModule.ControlCache.Clear()
+        AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, Nothing, AppContext.AppContext.AlterDeviceMode, "TEST", False, False, False)
     End Sub
 
     <Fact>
     Public Sub GeneralLogStartsAndStopsFromTheKeys()
-        MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        ' A page with a text, its log enabled from its popup.
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, 43, 21, 0))
+        page.HandlePopupCommand("WINEDITOR_POPUP_TEXT")
+        page.HandlePopupCommand("WINEDITOR_POPUP_LOGENABLE")
+        Assert.True(MelriZaCommonModule.FormStates(page.FormIndex).LogEnable)
         MelriZa.LogService.StartStop()
         Assert.True(MelriZa.LogService.IsLogging)
         MelriZa.LogService.ToggleLog()

@@ -946,6 +946,13 @@ Public Class LogClass
 
         ETLFileClose(ModuloLog_FileNumber)
         ETLFileOpen(ModuloLog_FileNumber, TempDataFile, OpenMode.Output, OpenAccess.Default, OpenShare.LockWrite)
+        ' The log's columns, counted from 1: each control of the windows logged, (its ID, its window).
+        Dim columns = (From w In Enumerable.Range(primafinestra, ultimafinestra - primafinestra + 1) Where MelriZaCommonModule.ControlCache.ContainsKey(w) From c In MelriZaCommonModule.ControlCache(w).Values Select New Integer() {c.ID, w}).ToList()
+        ReDim ColonneDifferentiGrafici(columns.Count, 2)
+        For i As Integer = 1 To columns.Count
+            ColonneDifferentiGrafici(i, 1) = columns(i - 1)(0)
+            ColonneDifferentiGrafici(i, 2) = columns(i - 1)(1)
+        Next
         ' AddPart must come before stampa_scale, which fills the current part's Channels and
         ' CurrentPartControls.
         MyLOGSESSION.AddPart(primafinestra, ultimafinestra, ColonneDifferentiGrafici)
