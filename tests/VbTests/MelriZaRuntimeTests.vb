@@ -28,6 +28,9 @@ Public Class MelriZaRuntimeTests
         Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
         listener.Stop()
         Dim previousStates() As MelriZa.DisplayFormStateClass = MelriZaCommonModule.FormStates
+        ' A main window left by another test polls on its timer, and each poll marks the knob data stale.
+        Dim polling As Boolean = AppContext.AppContext.PollingEnabled
+        AppContext.AppContext.PollingEnabled = False
         MelriZaCommonModule.FormStates = {New MelriZa.DisplayFormStateClass()}
         KnobController._wordValues = New UInteger(6) {}
         KnobController.IsEnabled = True
@@ -58,6 +61,7 @@ Public Class MelriZaRuntimeTests
         Finally
             KnobController.ClosePort()
             MelriZaCommonModule.FormStates = previousStates
+            AppContext.AppContext.PollingEnabled = polling
         End Try
         Return KnobController.IsDataValid
     End Function
