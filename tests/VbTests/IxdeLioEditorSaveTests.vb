@@ -211,4 +211,24 @@ Public Class IxdeLioEditorSaveTests
         CType(Member(window, "salvaToolStripMenuItem"), ToolStripItem).PerformClick()
         window.Close()
     End Sub
+
+    <Fact>
+    Public Sub AFormulaTypedInTheFormulasPanelIsSaved()
+        Assert.Equal(0, data.Run("/CREATE MIXER 8"))
+        Dim window As Form = OpenWindow("MIXER")
+        CType(Member(window, "MainTabs"), TabControl).SelectedTab = CType(Member(window, "TabPageCalibrations"), TabPage)
+        CType(Member(window, "TabCalibrationsObjects"), TabControl).SelectedTab = CType(Member(window, "TabPageCalibrationFormulas"), TabPage)
+        Application.DoEvents()
+        Dim formulas As Object = CallModule("IxdeLio.EditorPages", "GetFormulasControl")
+        MainMenuStart.AnswerNextDialog("F1")
+        CType(Member(formulas, "Formulas_Navigator_Aggiungi"), ToolStripItem).PerformClick()
+        ' The new formula's name is shown on its ID label; its text typed in the formula box.
+        Assert.Equal("F1", CType(Member(formulas, "FORMULA_ID"), Label).Text)
+        CType(Member(formulas, "FORMULA_CONTENT"), TextBox).Text = "X*2"
+        CType(Member(window, "salvaToolStripMenuItem"), ToolStripItem).PerformClick()
+        window.Close()
+        Dim saved As New DataSet
+        saved.ReadXml(data.DeviceFile("MIXER"), XmlReadMode.InferSchema)
+        Assert.Equal("X*2", saved.Tables("CalibrationFormulas").Select("ID = 'F1'").Single()("Formula"))
+    End Sub
 End Class

@@ -27,9 +27,10 @@ Partial Public Class FormulasControl
 
     Private tabOrderAttivo As Boolean
 
-    ''' <summary>The panel shown on the device's formulas when it loads.</summary>
+    ''' <summary>The panel shown on the device's formulas when it loads, the ID label on the current formula (its change shows the formula).</summary>
     Private Sub FormulasControl_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
         CollegaNavigatore(Formulas_Navigator, "CalibrationFormulas")
+        If FORMULA_ID.DataBindings.Count = 0 AndAlso Formulas_Navigator.BindingSource IsNot Nothing Then FORMULA_ID.DataBindings.Add("Text", Formulas_Navigator.BindingSource, "ID")
         CaricaPagina(False)
     End Sub
 
