@@ -231,4 +231,23 @@ Public Class IxdeLioEditorSaveTests
         saved.ReadXml(data.DeviceFile("MIXER"), XmlReadMode.InferSchema)
         Assert.Equal("X*2", saved.Tables("CalibrationFormulas").Select("ID = 'F1'").Single()("Formula"))
     End Sub
+
+    <Fact>
+    Public Sub AGroupAddedInTheGroupsPanelIsShownAndSaved()
+        Assert.Equal(0, data.Run("/CREATE VALVE 2"))
+        Dim window As Form = OpenWindow("VALVE")
+        CType(Member(window, "MainTabs"), TabControl).SelectedTab = CType(Member(window, "TabPageGroups"), TabPage)
+        Application.DoEvents()
+        Dim groups As Object = CallModule("IxdeLio.EditorPages", "GetGroupsControl")
+        MainMenuStart.AnswerNextDialog("G1")
+        CType(Member(groups, "Groups_Navigator_Aggiungi"), ToolStripItem).PerformClick()
+        ' The new group's name on its ID label, visible.
+        Assert.Equal("G1", CType(Member(groups, "GROUP_ID"), Label).Text)
+        Assert.True(CType(Member(groups, "GROUP_VISIBLE"), CheckBox).Checked)
+        CType(Member(window, "salvaToolStripMenuItem"), ToolStripItem).PerformClick()
+        window.Close()
+        Dim saved As New DataSet
+        saved.ReadXml(data.DeviceFile("VALVE"), XmlReadMode.InferSchema)
+        Assert.Equal("true", saved.Tables("Groups").Select("ID = 'G1'").Single()("Visible"))
+    End Sub
 End Class

@@ -32,11 +32,13 @@ Partial Public Class GroupsControl
     ''' <summary>The grid's current cell kept across a refresh.</summary>
     Private cellaCorrente As Point = New Point(-1, -1)
 
-    ''' <summary>The groups grid and navigator on the Groups table, its columns set for the language.</summary>
+    ''' <summary>The groups grid and navigator on the Groups table, its columns set for the language; the ID label and Visible box on the current group.</summary>
     Private Sub CaricaImpostazioniDataGrid()
         If Not DeviceDataSet.Tables.Contains("Groups") Then Exit Sub
         CollegaNavigatore(GroupsNavigator, "Groups")
         If GROUP_DATAGRID.DataSource IsNot GroupsNavigator.BindingSource Then GROUP_DATAGRID.DataSource = GroupsNavigator.BindingSource
+        If GROUP_ID.DataBindings.Count = 0 Then GROUP_ID.DataBindings.Add("Text", GroupsNavigator.BindingSource, "ID")
+        If GROUP_VISIBLE.DataBindings.Count = 0 Then GROUP_VISIBLE.DataBindings.Add("Checked", GroupsNavigator.BindingSource, "Visible", True, DataSourceUpdateMode.Never, False)
         SistemaAspettoTabellaGruppi()
     End Sub
 
