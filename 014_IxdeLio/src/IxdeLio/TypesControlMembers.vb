@@ -13,14 +13,14 @@ Partial Public Class TypesControl
     End Sub
 
     ''' <summary>
-    ''' The descriptor's row shown in the panel: each field TYPE_x takes the row's column x, each selector box the column its
+    ''' The descriptor's row shown in the panel: its ID label (TYPE_CODE) the ID, each field TYPE_x the row's column x, each selector box the column its
     ''' Tag names; the category's text follows.
     ''' </summary>
     Private Sub Aggiorna_visualizzazione_singolo_record(ByVal riga As DataRow)
         Dim eventi As Boolean = GestioneEventiAttiva
         GestioneEventiAttiva = False
         For Each campo As Control In New Control() {TYPE_CODE, TYPE_ADDRESS, TYPE_MAXSIZE, TYPE_VARIABLENAME, TYPE_CATEGORY, TYPE_NOTES, TextSelectorAddress, TextSelectorValue, TextSelectorSize}
-            Dim colonna As String = If(campo.Name.StartsWith("TYPE_"), campo.Name.Substring(5), CStr(campo.Tag))
+            Dim colonna As String = If(campo Is TYPE_CODE, "ID", If(campo.Name.StartsWith("TYPE_"), campo.Name.Substring(5), CStr(campo.Tag)))
             If riga.Table.Columns.Contains(colonna) Then campo.Text = Convert.ToString(riga(colonna), Globalization.CultureInfo.InvariantCulture)
         Next
         GestioneEventiAttiva = eventi
