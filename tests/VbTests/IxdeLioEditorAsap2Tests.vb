@@ -21,7 +21,6 @@ Public Class IxdeLioEditorAsap2Tests
         device.Tables("CalibrationScalings").Rows.Add("SPEED", 0.25, 0.0, 0.0, 1.0)
         device.Tables("Channels").Rows.Add("pump_speed", "4000", "PumpSpeed", "PumpSpeed", "Pump speed", "Pump speed", 0, "rpm", 2, False, 0, "SPEED", 0.0, 16383.75, 0.0, 8000.0, "0.0", "", True)
         device.Tables("CalibrationValues").Rows.Add("idle_target", "MAIN", "2000", "IdleTarget", "IdleTarget", "Idle target", "Idle target", 1, "rpm", 2, 2, False, 0, "SPEED", 0.0, 16383.75, 500.0, 1500.0, "0.00", "", True)
-        device.Tables.Add("CalibrationTypes").Columns.Add("ID")
         device.Tables("CalibrationTypes").Rows.Add("MAIN")
         ' The array tables as a device with arrays has them (the names check filters them by descriptor and ELF type).
         For Each arrays As String In {"CalibrationCurves", "CalibrationMaps", "CalibrationCuboids", "CalibrationSharedAxes"}

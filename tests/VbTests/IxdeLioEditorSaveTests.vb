@@ -250,4 +250,21 @@ Public Class IxdeLioEditorSaveTests
         saved.ReadXml(data.DeviceFile("VALVE"), XmlReadMode.InferSchema)
         Assert.Equal("true", saved.Tables("Groups").Select("ID = 'G1'").Single()("Visible"))
     End Sub
+
+    <Fact>
+    Public Sub ADescriptorAddedInTheTypesPanelIsShownAndSaved()
+        Assert.Equal(0, data.Run("/CREATE FILTER 1"))
+        Dim window As Form = OpenWindow("FILTER")
+        CType(Member(window, "MainTabs"), TabControl).SelectedTab = CType(Member(window, "TabPageCalibrations"), TabPage)
+        Application.DoEvents()
+        Dim types As Object = CallModule("IxdeLio.EditorPages", "GetTypesControl")
+        MainMenuStart.AnswerNextDialog("MAIN")
+        CType(Member(types, "AggiungiNuovoDescrittore"), ToolStripItem).PerformClick()
+        Assert.Equal("MAIN", CType(Member(types, "TYPE_CODE"), Label).Text)
+        CType(Member(window, "salvaToolStripMenuItem"), ToolStripItem).PerformClick()
+        window.Close()
+        Dim saved As New DataSet
+        saved.ReadXml(data.DeviceFile("FILTER"), XmlReadMode.InferSchema)
+        Assert.Equal(1, saved.Tables("CalibrationTypes").Select("ID = 'MAIN'").Length)
+    End Sub
 End Class
