@@ -211,4 +211,60 @@ Public Class IxdeLioEditorSaveTests
         CType(Member(window, "salvaToolStripMenuItem"), ToolStripItem).PerformClick()
         window.Close()
     End Sub
+
+    <Fact>
+    Public Sub AFormulaTypedInTheFormulasPanelIsSaved()
+        Assert.Equal(0, data.Run("/CREATE MIXER 8"))
+        Dim window As Form = OpenWindow("MIXER")
+        CType(Member(window, "MainTabs"), TabControl).SelectedTab = CType(Member(window, "TabPageCalibrations"), TabPage)
+        CType(Member(window, "TabCalibrationsObjects"), TabControl).SelectedTab = CType(Member(window, "TabPageCalibrationFormulas"), TabPage)
+        Application.DoEvents()
+        Dim formulas As Object = CallModule("IxdeLio.EditorPages", "GetFormulasControl")
+        MainMenuStart.AnswerNextDialog("F1")
+        CType(Member(formulas, "Formulas_Navigator_Aggiungi"), ToolStripItem).PerformClick()
+        ' The new formula's name is shown on its ID label; its text typed in the formula box.
+        Assert.Equal("F1", CType(Member(formulas, "FORMULA_ID"), Label).Text)
+        CType(Member(formulas, "FORMULA_CONTENT"), TextBox).Text = "X*2"
+        CType(Member(window, "salvaToolStripMenuItem"), ToolStripItem).PerformClick()
+        window.Close()
+        Dim saved As New DataSet
+        saved.ReadXml(data.DeviceFile("MIXER"), XmlReadMode.InferSchema)
+        Assert.Equal("X*2", saved.Tables("CalibrationFormulas").Select("ID = 'F1'").Single()("Formula"))
+    End Sub
+
+    <Fact>
+    Public Sub AGroupAddedInTheGroupsPanelIsShownAndSaved()
+        Assert.Equal(0, data.Run("/CREATE VALVE 2"))
+        Dim window As Form = OpenWindow("VALVE")
+        CType(Member(window, "MainTabs"), TabControl).SelectedTab = CType(Member(window, "TabPageGroups"), TabPage)
+        Application.DoEvents()
+        Dim groups As Object = CallModule("IxdeLio.EditorPages", "GetGroupsControl")
+        MainMenuStart.AnswerNextDialog("G1")
+        CType(Member(groups, "Groups_Navigator_Aggiungi"), ToolStripItem).PerformClick()
+        ' The new group's name on its ID label, visible.
+        Assert.Equal("G1", CType(Member(groups, "GROUP_ID"), Label).Text)
+        Assert.True(CType(Member(groups, "GROUP_VISIBLE"), CheckBox).Checked)
+        CType(Member(window, "salvaToolStripMenuItem"), ToolStripItem).PerformClick()
+        window.Close()
+        Dim saved As New DataSet
+        saved.ReadXml(data.DeviceFile("VALVE"), XmlReadMode.InferSchema)
+        Assert.Equal("true", saved.Tables("Groups").Select("ID = 'G1'").Single()("Visible"))
+    End Sub
+
+    <Fact>
+    Public Sub ADescriptorAddedInTheTypesPanelIsShownAndSaved()
+        Assert.Equal(0, data.Run("/CREATE FILTER 1"))
+        Dim window As Form = OpenWindow("FILTER")
+        CType(Member(window, "MainTabs"), TabControl).SelectedTab = CType(Member(window, "TabPageCalibrations"), TabPage)
+        Application.DoEvents()
+        Dim types As Object = CallModule("IxdeLio.EditorPages", "GetTypesControl")
+        MainMenuStart.AnswerNextDialog("MAIN")
+        CType(Member(types, "AggiungiNuovoDescrittore"), ToolStripItem).PerformClick()
+        Assert.Equal("MAIN", CType(Member(types, "TYPE_CODE"), Label).Text)
+        CType(Member(window, "salvaToolStripMenuItem"), ToolStripItem).PerformClick()
+        window.Close()
+        Dim saved As New DataSet
+        saved.ReadXml(data.DeviceFile("FILTER"), XmlReadMode.InferSchema)
+        Assert.Equal(1, saved.Tables("CalibrationTypes").Select("ID = 'MAIN'").Length)
+    End Sub
 End Class
