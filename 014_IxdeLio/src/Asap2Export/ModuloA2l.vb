@@ -30,14 +30,7 @@ Namespace lib_a2lgen_DN
                             If Not descriptors.Contains(Convert.ToString(row("CalibrationTypeID")).ToUpper()) Then row.Delete()
                         Next
                     End If
-                    If table.Columns.Contains("ASAPName") Then
-                        For Each row As DataRow In table.Select()
-                            Dim asapName As String = Convert.ToString(row("ASAPName"))
-                            If asapName = "" Then Continue For
-                            If useAsap3DisplayId AndAlso table.Columns.Contains("VarNameL" & languageIndex) Then row("VarNameL" & languageIndex) = asapName
-                            If useAsap3Name AndAlso table.Columns.Contains("FactoryName") Then row("FactoryName") = asapName
-                        Next
-                    End If
+                    UseAsap3Names(table, languageIndex, useAsap3DisplayId, useAsap3Name)
                 Next
                 device.AcceptChanges()
                 ' The copy keeps the device's file name, which the generator writes as the PROJECT name.
@@ -48,6 +41,20 @@ Namespace lib_a2lgen_DN
             End If
             exportResult = New Lib_a2lgen_DN().A2lgenDoA2L(iniFile, generatorFile, outputFile, CByte(If(createLogFile, 1, 0)), CByte(languageIndex))
             If tempFolder <> "" Then Directory.Delete(tempFolder, True)
+        End Sub
+
+        ''' <summary>
+        ''' Where a row of table has an ASAP3 name (ASAPName), it stands for its name in language
+        ''' languageIndex (useAsap3DisplayId) and for its FactoryName (useAsap3Name).
+        ''' </summary>
+        Public Sub UseAsap3Names(ByVal table As DataTable, ByVal languageIndex As Integer, ByVal useAsap3DisplayId As Boolean, ByVal useAsap3Name As Boolean)
+            If Not table.Columns.Contains("ASAPName") Then Exit Sub
+            For Each row As DataRow In table.Select()
+                Dim asapName As String = Convert.ToString(row("ASAPName"))
+                If asapName = "" Then Continue For
+                If useAsap3DisplayId AndAlso table.Columns.Contains("VarNameL" & languageIndex) Then row("VarNameL" & languageIndex) = asapName
+                If useAsap3Name AndAlso table.Columns.Contains("FactoryName") Then row("FactoryName") = asapName
+            Next
         End Sub
 
     End Module

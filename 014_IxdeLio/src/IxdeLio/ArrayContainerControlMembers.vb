@@ -334,11 +334,7 @@ Partial Public Class ArrayContainerControl
 
     ''' <summary>Arrays of another device added: the ELF variables picked from the editor's ELF.</summary>
     Private Sub CompleteWithDevice(ByVal nomeTabella As String)
-        FrmELFSymbolsCheck.CurrentTable = DeviceDataSet.Tables(nomeTabella)
-        DbWorkingData.i1QITa0qpm6hgLV7AUhX.xtR0qdVVQHK = True
-        Using elenco As New FrmELFSymbolsCheck
-            elenco.ShowDialog(FindForm())
-        End Using
+        ScegliVariabiliElf(nomeTabella, FindForm())
         CambiaRecordSecco()
     End Sub
 

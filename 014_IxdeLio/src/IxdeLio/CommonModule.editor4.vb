@@ -194,5 +194,14 @@ Partial Module CommonModule
     ''' <summary>The ASAP2 export is offered: the window's ASAP2 item and the objects' Exportable flag (the panels' ASAP2_version_5, ASAP2_EXPORT_ENABLED, Asap2files_visible).</summary>
     Public EnableAsap2 As Boolean = True
 
+    ''' <summary>Records of another device added to table nomeTabella: the ELF variables picked from the editor's ELF (FrmELFSymbolsCheck, its changes panel on).</summary>
+    Public Sub ScegliVariabiliElf(ByVal nomeTabella As String, ByVal proprietario As IWin32Window)
+        FrmELFSymbolsCheck.CurrentTable = DeviceDataSet.Tables(nomeTabella)
+        DbWorkingData.i1QITa0qpm6hgLV7AUhX.xtR0qdVVQHK = True
+        Using elenco As New FrmELFSymbolsCheck
+            elenco.ShowDialog(proprietario)
+        End Using
+    End Sub
+
 End Module
 End Namespace
