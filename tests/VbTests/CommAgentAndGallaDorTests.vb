@@ -24,6 +24,19 @@ Public Class CommAgentTests
 
         Dim startStop As RemotableCOMMStartStopClass = Nothing
         Dim agent As RemotableCOMMInterface = Nothing
+        ' An agent that another test's program started ends at its own watchdog's check: wait for it, so the tool starts its own.
+        Dim leftOver As RemotableCOMMInterface = Nothing
+        If New RemotableCOMMStartStopClass().InitRemoting(leftOver) Then
+            Dim waitStart As Integer = Environment.TickCount
+            Do While Environment.TickCount - waitStart < 45000
+                Try
+                    leftOver.GetCANBitRateList()
+                Catch ex As Exception
+                    Exit Do
+                End Try
+                Threading.Thread.Sleep(500)
+            Loop
+        End If
         Try
             Assert.True(ECT32AgentLibrary.Inizializzazione32AgentRemoting(startStop, agent))
         Finally
