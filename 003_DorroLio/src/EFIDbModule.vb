@@ -774,6 +774,8 @@ fatal:
 
         tabView.Sort = aggiuntaColonne
 
+        ' Mono's binding source hands the view its own filter (none) when the view is set: it is given the view's.
+        Source.Filter = tabView.RowFilter
         Source.DataSource = tabView
 
         gri.Columns.Clear()

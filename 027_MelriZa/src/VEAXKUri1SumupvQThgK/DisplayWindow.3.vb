@@ -88,7 +88,7 @@ Partial Friend Class DisplayController
                 Dim CS As Boolean = AppContext.Q8pic4HomeDevice : AppContext.Q8pic4HomeDevice = True : MelriZaCommonModule.RetryCount = FormIndex : frmDeviceChannel.ShowDialog(frmMDI) : AppContext.Q8pic4HomeDevice = CS
                 ' On cancel this branch exits and skips the common refresh at the end. If
                 ' setCurrentDtb fails, no control is added but the refresh still runs.
-                If MelriZaCommonModule.CurrentConfig.ChFormChannel <> "" And MelriZaCommonModule.ColumnDefinitions(0).Name <> "" Then
+                If MelriZaCommonModule.CurrentConfig.ChFormDevice <> "" And MelriZaCommonModule.ColumnDefinitions(0).Name <> "" Then
                     Dim fm As String = ""
 
                     If MelriZaCommonModule.FormStates(FormIndex).setCurrentDtb(AppContext.MainForm, AppContext.RemoteDeviceManager, MelriZaCommonModule.CurrentConfig.ChFormDevice, AppContext.DeviceCatalog) = True Then

@@ -370,21 +370,17 @@ Partial Friend Module MelriZaCommonModule
         Public CalibrationDescriptor As String
         Public CalibrationName As String
         Public ChFormChannel As String
-        Public ChFormDevice As String
         Public ChannelDescription As String
         Public ChannelName As String
         Public ChannelUnit As String
         Public ControlloTipoPAeD As String
-        Public Descriptor As String
         Public DevName As String
-        Public DeviceBaseKey As String
         Public DeviceBaseName As String
         Public DeviceCompleteName As String
         Public DeviceFilePath As String
         Public DeviceFilter As String
         Public DeviceGroupName As String
         Public DeviceName As String
-        Public DeviceShortName As String
         Public IDTableName As String
         Public IOname As String
         Public InternalDescriptorENIDAndSuchlike As String
@@ -418,10 +414,8 @@ Partial Friend Module MelriZaCommonModule
         Public GroupCode As String
         Public CalibrationCategory As Integer
         Public CalibrationCount As Integer
-        Public CalibrationIndex As Integer
         Public CalibrationTableIndex As Integer
         Public ChannelIndex As Integer
-        Public DescriptorCategory As Integer
         Public DeviceEfiId As Integer
         Public EfiId As Integer
         Public NewCategory As Integer
@@ -455,7 +449,6 @@ Partial Friend Module MelriZaCommonModule
         Public ItCanAddressDescriptorAttribute As Boolean
         Public KeepVariableColumnValues As Boolean
         Public LocalLanguageActive As Boolean
-        Public MultiDimensional As Boolean
         Public NewDevice_Abort As Boolean
         Public NewDevice_MainDevice As Boolean
         Public NewDevice_NeedToBePrepared As Boolean
@@ -463,13 +456,91 @@ Partial Friend Module MelriZaCommonModule
         Public OutOfDisplay As Boolean
         Public SelectionEnabled As Boolean
         Public SettedViaProgram As Boolean
-        Public ShowCalibrations As Boolean
-        Public ShowDevices As Boolean
         Public SingleSelection As Boolean
         Public TipoControlloDatiIncolonnati2_Checked As Boolean
-        Public WritableOnly As Boolean
         Public cTipoControlloDAlias As Boolean
         Public controllaSoloCanaliImportazione As Boolean
+        ''' <summary>The display editor's and RememberDevice's names for the picker's fields above.</summary>
+        Public Property ChFormDevice As String
+            Get
+                Return DeviceName
+            End Get
+            Set(value As String)
+                DeviceName = value
+            End Set
+        End Property
+        Public Property DeviceBaseKey As String
+            Get
+                Return DeviceName
+            End Get
+            Set(value As String)
+                DeviceName = value
+            End Set
+        End Property
+        Public Property DeviceShortName As String
+            Get
+                Return DeviceCompleteName
+            End Get
+            Set(value As String)
+                DeviceCompleteName = value
+            End Set
+        End Property
+        Public Property ShowDevices As Boolean
+            Get
+                Return ChannelSelection
+            End Get
+            Set(value As Boolean)
+                ChannelSelection = value
+            End Set
+        End Property
+        Public Property ShowCalibrations As Boolean
+            Get
+                Return CalibrationMode
+            End Get
+            Set(value As Boolean)
+                CalibrationMode = value
+            End Set
+        End Property
+        Public Property WritableOnly As Boolean
+            Get
+                Return OddTypesOnly
+            End Get
+            Set(value As Boolean)
+                OddTypesOnly = value
+            End Set
+        End Property
+        Public Property MultiDimensional As Boolean
+            Get
+                Return SingleSelection
+            End Get
+            Set(value As Boolean)
+                SingleSelection = value
+            End Set
+        End Property
+        Public Property Descriptor As String
+            Get
+                Return CalibrationDescriptor
+            End Get
+            Set(value As String)
+                CalibrationDescriptor = value
+            End Set
+        End Property
+        Public Property CalibrationIndex As Integer
+            Get
+                Return CalibrationTableIndex
+            End Get
+            Set(value As Integer)
+                CalibrationTableIndex = value
+            End Set
+        End Property
+        Public Property DescriptorCategory As Integer
+            Get
+                Return CalibrationCategory
+            End Get
+            Set(value As Integer)
+                CalibrationCategory = value
+            End Set
+        End Property
 
     End Structure
 

@@ -136,7 +136,7 @@ Partial Module CalibrationTools
             'in un grafico o se sono in edit rete, perchè se è fisso va bene e se voglio modificare le proprietà lo devo inhibire
 
             Dim ZeroBaseAndNOTZeroBased As Boolean = False
-            Dim globalDeviceId As Integer = -1
+            Dim globalDeviceId As String = "-1"
 
             ' With no device connection the ID stays -1, ZeroBaseAndNOTZeroBased stays False and
             ' the lookup goes by table address.

@@ -1,0 +1,95 @@
+Imports System.IO
+Imports Xunit
+Imports App.DeviceStatus
+Imports W7kHE9rWcbWLx9JQ3mTM
+
+' 027 MelriZa, the display editor's objects: each kind added from the page's popup through the
+' channel picker (frmDeviceChannel), the page saved and opened again with the objects' settings.
+Public Class MelriZaEditorObjectsTests
+    Implements IDisposable, IClassFixture(Of MelriZaMainWindow)
+
+    Private ReadOnly folder As String
+
+    Public Sub New(ByVal start As MelriZaMainWindow)
+        folder = Path.Combine(start.DataDir, Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Environment.CurrentDirectory = folder
+        AppContext.AppContext.ExportDataWindowEnabled = True
+        MelriZaCommonModule.OperatorName = "L1"
+        ' The calibration editor's test device (K1, map M1) with two channels: RPM (a measure,
+        ' static table entry 0) and POT (writable, entry 1).
+        Directory.CreateDirectory("Templates")
+        File.Copy(Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "Templates", "template.XML"), Path.Combine("Templates", "template.XML"))
+        DalmeTraDevice.WriteCalibrationDevice()
+        Dim data As New DataSet
+        data.ReadXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"))
+        data.Tables("Channels").Columns.Add("TabAdr", GetType(Integer))
+        data.Tables("Channels").Columns.Add("OffsetByte", GetType(Integer))
+        data.Tables("Channels").Columns.Add("Default", GetType(Long))
+        data.Tables("Channels").Columns.Add("CorrectionType", GetType(Integer))
+        For Each channel As Object() In {New Object() {"RPM", 0, 0}, New Object() {"POT", 1, 1}}
+            Dim row As DataRow = data.Tables("Channels").NewRow()
+            row("FactoryName") = channel(0) : row("VarNameL1") = channel(0) : row("DescL1") = channel(0)
+            row("Type") = channel(1) : row("TabAdr") = channel(2) : row("OffsetByte") = channel(2) : row("NByte") = 1 : row("Default") = 0 : row("CorrectionType") = 0
+            row("MinGraph") = 0 : row("MaxGraph") = 255 : row("Unit") = "rpm" : row("Channel_ScalingID") = "IDENTITY"
+            row("Min") = 0 : row("Max") = 255 : row("Format") = "0" : row("Signed") = False
+            data.Tables("Channels").Rows.Add(row)
+        Next
+        data.WriteXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
+        AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, Nothing, AppContext.AppContext.AlterDeviceMode, "TEST", False, False, False)
+        MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
+        MelriZaCommonModule.ControlCache.Clear()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ApplicationRuntime.PollingModule.StopCommunication()
+        For i As Integer = 0 To UBound(MelriZaCommonModule.FormStates)
+            If MelriZaCommonModule.FormStates(i).Loaded AndAlso MelriZaCommonModule.ItemControllers(i) IsNot Nothing Then
+                MelriZaCommonModule.ItemControllers(i).Modified = False
+                MelriZaCommonModule.ItemControllers(i).OnFormClosing(Nothing, New FormClosingEventArgs(CloseReason.UserClosing, False))
+            End If
+        Next
+        Environment.CurrentDirectory = Path.GetDirectoryName(folder)
+    End Sub
+
+    ' The popup's command on a page, the picker answered as the user answers it once it shows.
+    Private Shared Sub AddThroughPicker(ByVal page As VEAXKUri1SumupvQThgK.DisplayController, ByVal command As String, ByVal answer As Action(Of MelriZa.frmDeviceChannel))
+        Dim timer As New System.Windows.Forms.Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   Dim picker As MelriZa.frmDeviceChannel = Application.OpenForms.OfType(Of MelriZa.frmDeviceChannel)().FirstOrDefault()
+                                   If picker Is Nothing OrElse Not picker.SelectB.Visible Then Exit Sub
+                                   timer.Stop()
+                                   answer(picker)
+                               End Sub
+        timer.Start()
+        page.HandlePopupCommand(command)
+        timer.Dispose()
+    End Sub
+
+    ' The channel of that name ticked, then Select.
+    Private Shared Sub TickChannel(ByVal picker As MelriZa.frmDeviceChannel, ByVal name As String)
+        For Each row As DataGridViewRow In picker.ListaCanali.Rows
+            If CStr(row.Cells("FactoryName").Value) = name Then row.Cells("Chk").Value = True
+        Next
+        picker.SelezioneOk()
+    End Sub
+
+    <Fact>
+    Public Sub PickerListsTheMeasuresAndItsPickLandsOnTheLed()
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        Dim listed As String() = Nothing
+        AddThroughPicker(page, "WINEDITOR_POPUP_LED", Sub(picker)
+                                                          listed = picker.ListaCanali.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("FactoryName").Value)).ToArray()
+                                                          TickChannel(picker, "RPM")
+                                                      End Sub)
+        ' Only the measures (even types) are offered for a LED; the writable POT is not.
+        Assert.Equal({"RPM"}, listed)
+        Dim led As TalvaLor.CtrlWinClass = Assert.Single(MelriZaCommonModule.ControlCache(0).Values)
+        Assert.Equal(MelriZa.enumDisplayObjectType.TIPO_LED_DI_STATO, CType(led.tipo, MelriZa.enumDisplayObjectType))
+        Assert.Equal("RPM", led.VarAddressAndSize.VarSource.FactoryName)
+        Assert.Equal(0, led.VarAddressAndSize.VarSource.StaticTableIndex)
+        Assert.Equal("ENGINE", led.DbMisBasePuro_get())
+    End Sub
+
+End Class
