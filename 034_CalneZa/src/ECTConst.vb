@@ -95,8 +95,9 @@ Public Module ECTConst
         BSEGxOFFS = 16
         BSEGxOFFSxDEA = 17
         DEA = 18
-        CAN = 19
-        ETH = 20
+        ' The display pages' names: CAN an address (saved as 0x…), ETH a channel of the static table (a device not read from an ELF).
+        CAN = 1
+        ETH = 2
         ' A channel of the static table (in flash), stored by the display pages as "*index".
         FLASH = 2
         OPSTACK = 22

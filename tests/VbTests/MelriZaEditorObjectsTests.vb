@@ -35,6 +35,10 @@ Public Class MelriZaEditorObjectsTests
             row("Min") = 0 : row("Max") = 255 : row("Format") = "0" : row("Signed") = False
             data.Tables("Channels").Rows.Add(row)
         Next
+        ' Its calibration table with no learn addresses (the device list reads them), read in blocks of 128 bytes.
+        data.Tables("MemoryMap").Columns.Add("XA_EnableAddress", GetType(String), "''")
+        data.Tables("MemoryMap").Columns.Add("XA_LearnStartAddress", GetType(String), "''")
+        data.Tables("MemoryMap").Columns.Add("MaxDownloadBuffer", GetType(Integer), "128")
         data.WriteXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
         AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, Nothing, AppContext.AppContext.AlterDeviceMode, "TEST", False, False, False)
         MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
@@ -60,6 +64,8 @@ Public Class MelriZaEditorObjectsTests
                                    If picker Is Nothing OrElse Not picker.SelectB.Visible Then Exit Sub
                                    timer.Stop()
                                    answer(picker)
+                                   ' An answer that does not close it leaves it cancelled, not open.
+                                   If picker.Visible Then picker.Close()
                                End Sub
         timer.Start()
         page.HandlePopupCommand(command)
@@ -90,6 +96,43 @@ Public Class MelriZaEditorObjectsTests
         Assert.Equal("RPM", led.VarAddressAndSize.VarSource.FactoryName)
         Assert.Equal(0, led.VarAddressAndSize.VarSource.StaticTableIndex)
         Assert.Equal("ENGINE", led.DbMisBasePuro_get())
+    End Sub
+
+    <Fact>
+    Public Sub PageOfPotAndMemoryValueIsSavedAndOpenedBack()
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        Dim listed As String() = Nothing
+        AddThroughPicker(page, "WINEDITOR_POPUP_POT", Sub(picker)
+                                                          listed = picker.ListaCanali.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("FactoryName").Value)).ToArray()
+                                                          TickChannel(picker, "POT")
+                                                      End Sub)
+        ' Only the writable channels (odd types) are offered for a pot.
+        Assert.Equal({"POT"}, listed)
+        ' A memory value asks for the device only.
+        AddThroughPicker(page, "WINEDITOR_POPUP_MEMORYADDRESS", Sub(picker)
+                                                                    picker.ListaDevice.Rows(0).Selected = True
+                                                                    picker.SelezioneOk()
+                                                                End Sub)
+        Dim made As List(Of TalvaLor.CtrlWinClass) = MelriZaCommonModule.ControlCache(slot).Values.OrderBy(Function(c) c.tipo).ToList()
+        Assert.Equal({6S, 11S}, made.Select(Function(c) c.tipo).ToArray())
+        page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
+        Dim saved As String = MelriZaCommonModule.FormStates(slot).Databasepath & "\PAGE.WDBX"
+
+        ' The program started again, with no page open.
+        page.Modified = False
+        page.OnFormClosing(Nothing, New FormClosingEventArgs(CloseReason.UserClosing, False))
+        MelriZaCommonModule.ControlCache.Clear()
+        MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
+        Dim opened As Integer = CalibrationTools.OpenDeviceWindow(saved, True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, "")
+        Assert.True(opened >= 0)
+        Dim back As List(Of TalvaLor.CtrlWinClass) = MelriZaCommonModule.ControlCache(opened).Values.OrderBy(Function(c) c.tipo).ToList()
+        Assert.Equal({6S, 11S}, back.Select(Function(c) c.tipo).ToArray())
+        ' The pot on the POT channel (static table entry 1), the memory value at its address.
+        Assert.Equal(1, back(0).VarAddressAndSize.VarSource.StaticTableIndex)
+        Assert.Equal(-1, back(1).VarAddressAndSize.VarSource.StaticTableIndex)
+        Assert.Equal("0x0", back(1).CustomTitle)
+        Assert.All(back, Sub(c) Assert.Equal("ENGINE", c.DbMisBasePuro_get()))
     End Sub
 
 End Class

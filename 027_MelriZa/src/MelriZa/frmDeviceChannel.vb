@@ -1018,7 +1018,7 @@ Partial Public Class frmDeviceChannel
 
     Public Sub AddNode(ByVal radice As TreeNode, ByVal riga As DataRow)
         Dim idgruppo As String = CStr(riga.Item("ID"))
-        Dim testo As String = CStr(riga.Item(ServerAddress))
+        Dim testo As String = CStr(riga.Item(LangNameColumn))
         Dim icompletepath As String
         Dim arrIDGRUPPO() As String = Split(idgruppo, ".")
         icompletepath = arrIDGRUPPO(0)

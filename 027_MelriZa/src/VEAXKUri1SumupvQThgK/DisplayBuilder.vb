@@ -269,7 +269,7 @@ Partial Friend Class DisplayController
 					ctrl.CustomValueBackcolor = MelriZaCommonModule.MarginTop
 					ctrl.CustomTitlePosition = 1
 					ctrl.CustomAuxiliaryTextPosition = 1
-					ctrl.Fonte = MelriZaCommonModule.DisplayFont
+					ctrl.Fonte = MelriZaCommonModule.FontDefaultNew
 				End With
 			Case TTipo.BP
 				ctrl.DtbTitle(0) = CStr(valueRows(0).Item("VarNameL" & Trim(Str(0))))
