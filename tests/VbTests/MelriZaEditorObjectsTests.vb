@@ -135,4 +135,43 @@ Public Class MelriZaEditorObjectsTests
         Assert.All(back, Sub(c) Assert.Equal("ENGINE", c.DbMisBasePuro_get()))
     End Sub
 
+    <Fact>
+    Public Sub LedAndPotShowTheirChannelsPolledFromTheEcu()
+        ' The ECU: static table at &H3000 (its start at address 0); entry 0 (RPM) a byte at &H2000
+        ' holding 42, entry 1 (POT) a byte at &H2001 holding 7 (the device's microchip LSB first).
+        Using image As New FileStream(Path.Combine(Path.GetTempPath(), "EcbClientDLL-ecu.img"), FileMode.OpenOrCreate, FileAccess.Write, FileShare.ReadWrite)
+            image.Write({0, 0, &H30, 0}, 0, 4)
+            image.Seek(&H2000, SeekOrigin.Begin)
+            image.Write({42, 7}, 0, 2)
+            image.Seek(&H3000, SeekOrigin.Begin)
+            image.Write({0, &H20, 0, 0, 1, 0, 1, &H20, 0, 0, 1, 0}, 0, 12)
+        End Using
+        ' The page made off line and saved, then opened on line (the line as /ONLINE opens it).
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        AddThroughPicker(page, "WINEDITOR_POPUP_LED", Sub(picker) TickChannel(picker, "RPM"))
+        AddThroughPicker(page, "WINEDITOR_POPUP_POT", Sub(picker) TickChannel(picker, "POT"))
+        page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
+        Dim saved As String = MelriZaCommonModule.FormStates(slot).Databasepath & "\PAGE.WDBX"
+        page.Modified = False
+        page.OnFormClosing(Nothing, New FormClosingEventArgs(CloseReason.UserClosing, False))
+        MelriZaCommonModule.ControlCache.Clear()
+        MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
+        ApplicationRuntime.PollingModule.ConnectToServer(AppContext.AppContext.Devices(0))
+        MelriZaCommonModule.IsGridVisible = AppContext.AppContext.Devices(0).Connected
+        Assert.True(MelriZaCommonModule.IsGridVisible)
+        Dim opened As Integer = CalibrationTools.OpenDeviceWindow(saved, True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, "")
+        Dim made As List(Of TalvaLor.CtrlWinClass) = MelriZaCommonModule.ControlCache(opened).Values.OrderBy(Function(c) c.tipo).ToList()
+
+        ' The program's own poll ticks (the main window's timer), until both are read.
+        CalibrationTools.RefreshUpdatableState()
+        ApplicationRuntime.PollingModule.RefreshEnabledDeviceTables()
+        For tick As Integer = 1 To 20
+            MainWindow.MainWindowModule.RunUpdateCycle()
+            Application.DoEvents()
+            If made.All(Function(c) c.RisultatoUltimaLettura) Then Exit For
+        Next
+        Assert.Equal({42UL, 7UL}, made.Select(Function(c) c.Valore_ULONG_DaDevice).ToArray())
+    End Sub
+
 End Class
