@@ -174,4 +174,33 @@ Public Class MelriZaEditorObjectsTests
         Assert.Equal({42UL, 7UL}, made.Select(Function(c) c.Valore_ULONG_DaDevice).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub CalibrationValueAndMapArePickedFromTheDescriptorsCalibrations()
+        ' A calibration page (the mode its opening sets).
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        MelriZaCommonModule.FormStates(slot).Sottomodalita_comunicazione = MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE
+        Dim listed As String() = Nothing
+        AddThroughPicker(page, "WINEDITOR_POPUP_CALIBRATIONVALUE", Sub(picker)
+                                                                       ' The page's first calibration: its descriptor chosen.
+                                                                       picker.ListaDescrittori.SelectedIndex = 0
+                                                                       listed = picker.ListaCanali.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("FactoryName").Value)).ToArray()
+                                                                       TickChannel(picker, "K1")
+                                                                   End Sub)
+        Assert.Equal({"K1"}, listed)
+        ' The next pick offers the page's descriptor, and a map is picked alone, by its row.
+        AddThroughPicker(page, "WINEDITOR_POPUP_CALIBRATIONMAP", Sub(picker)
+                                                                     listed = {picker.ListaDescrittori.Text}
+                                                                     picker.ListaCanali.Rows(0).Selected = True
+                                                                     picker.SelezioneOk()
+                                                                 End Sub)
+        Assert.Equal({"MAIN"}, listed)
+        Dim made As List(Of TalvaLor.CtrlWinClass) = MelriZaCommonModule.ControlCache(slot).Values.OrderBy(Function(c) c.tipo).ToList()
+        Assert.Equal({103S, 105S}, made.Select(Function(c) c.tipo).ToArray())
+        Assert.Equal({"K1", "M1"}, made.Select(Function(c) c.VarAddressAndSize.VarSource.FactoryName).ToArray())
+        ' Their places in the calibration table.
+        Assert.Equal({0L, 2L}, made.Select(Function(c) c.VarAddressAndSize.VarSource.CalibrationOffset).ToArray())
+        Assert.Equal("MAIN", MelriZaCommonModule.FormStates(slot).Base.Descriptor)
+    End Sub
+
 End Class
