@@ -279,7 +279,7 @@ Public Module StringModule
 
     ' Funzione per evitare errori nelle CONVERT se l'oggetto è nothing
     Public Function StringaNonNull(ByVal stringa As Object) As String
-        If IsDBNull(stringa) = True Then
+        If stringa Is Nothing OrElse IsDBNull(stringa) = True Then
             Return ""
         Else
             Return CStr(stringa)

@@ -203,4 +203,38 @@ Public Class MelriZaEditorObjectsTests
         Assert.Equal("MAIN", MelriZaCommonModule.FormStates(slot).Base.Descriptor)
     End Sub
 
+    <Fact>
+    Public Sub TitleAndFormatChangedInThePropertiesWindowAreKept()
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        AddThroughPicker(page, "WINEDITOR_POPUP_MEASURE", Sub(picker) TickChannel(picker, "RPM"))
+        ' Edit mode, which the interface permission key grants (refused by the stand-in), then the
+        ' popup's Properties on the measure just added (it is selected).
+        MelriZaCommonModule.FormStates(slot).Modifica_Abilitata = True
+        page.HandlePopupCommand("WINEDITOR_POPUP_PROPERTIES")
+        Dim properties As MelriZa.frmProperties = AppContext.AppContext.PropertyController
+        Assert.True(properties.Visible)
+        ' The title typed in its row (8) of the main settings grid, the format in its row (12) of
+        ' the scaling grid, then Apply.
+        Grid(properties, "_mainGrid").Rows(8).Cells(0).Value = "SPEED"
+        Grid(properties, "_scalingGrid").Rows(12).Cells(0).Value = "0.0"
+        properties.Apply_gen(True)
+        Dim measure As TalvaLor.CtrlWinClass = Assert.Single(MelriZaCommonModule.ControlCache(slot).Values)
+        Assert.Equal({"SPEED", "0.0"}, {measure.CustomTitle, measure.CustomFormat})
+
+        page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
+        Dim saved As String = MelriZaCommonModule.FormStates(slot).Databasepath & "\PAGE.WDBX"
+        page.Modified = False
+        page.OnFormClosing(Nothing, New FormClosingEventArgs(CloseReason.UserClosing, False))
+        MelriZaCommonModule.ControlCache.Clear()
+        MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
+        Dim opened As Integer = CalibrationTools.OpenDeviceWindow(saved, True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, "")
+        measure = Assert.Single(MelriZaCommonModule.ControlCache(opened).Values)
+        Assert.Equal({"SPEED", "0.0"}, {measure.CustomTitle, measure.CustomFormat})
+    End Sub
+
+    Private Shared Function Grid(ByVal properties As MelriZa.frmProperties, ByVal name As String) As DataGridView
+        Return CType(GetType(MelriZa.frmProperties).GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(properties), DataGridView)
+    End Function
+
 End Class
