@@ -1,13 +1,13 @@
 ''' <summary>
 ''' Codes of the display program's controls (CtrlWinClass.tipo, as its builder and polling read
-''' them: 1 measure, 2 text that can act as a command, 3 chart, 4 LED, 5 gauge, 6 potentiometer,
+''' them: 1 text that can act as a command, 2 measure, 3 chart, 4 LED, 5 gauge, 6 potentiometer,
 ''' 11 numeric text) and of the potentiometer's slider kinds (CtrlWinClass.PotSliderID, 1 to 7,
 ''' 7 being the default the loader puts for 0).
 ''' </summary>
 Public NotInheritable Class MiscEnum
     Public Enum TipoControllo As Short
-        Misura = 1
-        Switch = 2
+        Switch = 1
+        Misura = 2
         Grafico = 3
         CBitPushButton = 4
         Gauge = 5

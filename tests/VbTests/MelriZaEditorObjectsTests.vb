@@ -80,6 +80,48 @@ Public Class MelriZaEditorObjectsTests
         picker.SelezioneOk()
     End Sub
 
+    ' The ECU: static table at &H3000 (its start at address 0); entry 0 (RPM) a byte at &H2000
+    ' holding 42, entry 1 (POT) a byte at &H2001 holding 7 (the device's microchip LSB first). A
+    ' page of the popup's commands, made off line and saved, then opened on line (as /ONLINE opens
+    ' the line): its controls.
+    Private Shared Function PageOnLine(ByVal ParamArray adds As String()) As List(Of TalvaLor.CtrlWinClass)
+        Using image As New FileStream(Path.Combine(Path.GetTempPath(), "EcbClientDLL-ecu.img"), FileMode.OpenOrCreate, FileAccess.Write, FileShare.ReadWrite)
+            image.Write({0, 0, &H30, 0}, 0, 4)
+            image.Seek(&H2000, SeekOrigin.Begin)
+            image.Write({42, 7}, 0, 2)
+            image.Seek(&H3000, SeekOrigin.Begin)
+            image.Write({0, &H20, 0, 0, 1, 0, 1, &H20, 0, 0, 1, 0}, 0, 12)
+        End Using
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        For Each add As String In adds
+            AddThroughPicker(page, add, Sub(picker) TickChannel(picker, If(add = "WINEDITOR_POPUP_POT", "POT", "RPM")))
+        Next
+        page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
+        Dim saved As String = MelriZaCommonModule.FormStates(slot).Databasepath & "\PAGE.WDBX"
+        page.Modified = False
+        page.OnFormClosing(Nothing, New FormClosingEventArgs(CloseReason.UserClosing, False))
+        MelriZaCommonModule.ControlCache.Clear()
+        MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
+        ApplicationRuntime.PollingModule.ConnectToServer(AppContext.AppContext.Devices(0))
+        MelriZaCommonModule.IsGridVisible = AppContext.AppContext.Devices(0).Connected
+        Assert.True(MelriZaCommonModule.IsGridVisible)
+        Dim opened As Integer = CalibrationTools.OpenDeviceWindow(saved, True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, "")
+        CalibrationTools.RefreshUpdatableState()
+        ApplicationRuntime.PollingModule.RefreshEnabledDeviceTables()
+        Return MelriZaCommonModule.ControlCache(opened).Values.OrderBy(Function(c) c.tipo).ToList()
+    End Function
+
+    ' The program's own poll ticks (the main window's timer, 20 ms apart), until the condition holds.
+    Private Shared Sub Poll(ByVal until As Func(Of Boolean))
+        For tick As Integer = 1 To 20
+            Threading.Thread.Sleep(20)
+            MainWindow.MainWindowModule.RunUpdateCycle()
+            Application.DoEvents()
+            If until() Then Exit For
+        Next
+    End Sub
+
     <Fact>
     Public Sub PickerListsTheMeasuresAndItsPickLandsOnTheLed()
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
@@ -137,40 +179,8 @@ Public Class MelriZaEditorObjectsTests
 
     <Fact>
     Public Sub LedAndPotShowTheirChannelsPolledFromTheEcu()
-        ' The ECU: static table at &H3000 (its start at address 0); entry 0 (RPM) a byte at &H2000
-        ' holding 42, entry 1 (POT) a byte at &H2001 holding 7 (the device's microchip LSB first).
-        Using image As New FileStream(Path.Combine(Path.GetTempPath(), "EcbClientDLL-ecu.img"), FileMode.OpenOrCreate, FileAccess.Write, FileShare.ReadWrite)
-            image.Write({0, 0, &H30, 0}, 0, 4)
-            image.Seek(&H2000, SeekOrigin.Begin)
-            image.Write({42, 7}, 0, 2)
-            image.Seek(&H3000, SeekOrigin.Begin)
-            image.Write({0, &H20, 0, 0, 1, 0, 1, &H20, 0, 0, 1, 0}, 0, 12)
-        End Using
-        ' The page made off line and saved, then opened on line (the line as /ONLINE opens it).
-        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
-        AddThroughPicker(page, "WINEDITOR_POPUP_LED", Sub(picker) TickChannel(picker, "RPM"))
-        AddThroughPicker(page, "WINEDITOR_POPUP_POT", Sub(picker) TickChannel(picker, "POT"))
-        page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
-        Dim saved As String = MelriZaCommonModule.FormStates(slot).Databasepath & "\PAGE.WDBX"
-        page.Modified = False
-        page.OnFormClosing(Nothing, New FormClosingEventArgs(CloseReason.UserClosing, False))
-        MelriZaCommonModule.ControlCache.Clear()
-        MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
-        ApplicationRuntime.PollingModule.ConnectToServer(AppContext.AppContext.Devices(0))
-        MelriZaCommonModule.IsGridVisible = AppContext.AppContext.Devices(0).Connected
-        Assert.True(MelriZaCommonModule.IsGridVisible)
-        Dim opened As Integer = CalibrationTools.OpenDeviceWindow(saved, True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, "")
-        Dim made As List(Of TalvaLor.CtrlWinClass) = MelriZaCommonModule.ControlCache(opened).Values.OrderBy(Function(c) c.tipo).ToList()
-
-        ' The program's own poll ticks (the main window's timer), until both are read.
-        CalibrationTools.RefreshUpdatableState()
-        ApplicationRuntime.PollingModule.RefreshEnabledDeviceTables()
-        For tick As Integer = 1 To 20
-            MainWindow.MainWindowModule.RunUpdateCycle()
-            Application.DoEvents()
-            If made.All(Function(c) c.RisultatoUltimaLettura) Then Exit For
-        Next
+        Dim made As List(Of TalvaLor.CtrlWinClass) = PageOnLine("WINEDITOR_POPUP_LED", "WINEDITOR_POPUP_POT")
+        Poll(Function() made.All(Function(c) c.RisultatoUltimaLettura))
         Assert.Equal({42UL, 7UL}, made.Select(Function(c) c.Valore_ULONG_DaDevice).ToArray())
     End Sub
 
@@ -231,6 +241,22 @@ Public Class MelriZaEditorObjectsTests
         Dim opened As Integer = CalibrationTools.OpenDeviceWindow(saved, True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, "")
         measure = Assert.Single(MelriZaCommonModule.ControlCache(opened).Values)
         Assert.Equal({"SPEED", "0.0"}, {measure.CustomTitle, measure.CustomFormat})
+    End Sub
+
+    <Fact>
+    Public Sub StripChartDrawsThePolledChannelOverTime()
+        Dim measure As TalvaLor.CtrlWinClass = Assert.Single(PageOnLine("WINEDITOR_POPUP_MEASURE"))
+        ' The popup's strip chart item on the page.
+        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(measure.windowindex)
+        page.HandlePopupCommand("WINEDITOR_POPUP_SEND_TO_CHART")
+        Assert.Equal(MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY_STRIPCHART, MelriZaCommonModule.FormStates(measure.windowindex).Sottomodalita_comunicazione)
+        Dim line As Nevron.Chart.NLineSeries = CType(page.ChartPane.ChartControl.Charts(0).Series(0), Nevron.Chart.NLineSeries)
+        Poll(Function() measure.RisultatoUltimaLettura)
+        Dim lastTime As Double = CDbl(line.XValues(line.XValues.Count - 1))
+        Poll(Function() CDbl(line.XValues(line.XValues.Count - 1)) > lastTime)
+        ' The newest point is at a later time, at the channel's value.
+        Assert.True(CDbl(line.XValues(line.XValues.Count - 1)) > lastTime)
+        Assert.Equal(42.0, CDbl(line.Values(line.Values.Count - 1)))
     End Sub
 
     Private Shared Function Grid(ByVal properties As MelriZa.frmProperties, ByVal name As String) As DataGridView
