@@ -11,8 +11,8 @@ Partial Friend Class frmDeviceEditor
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Receives a value from EstrapolaDatiDaIdEstesoSingolo in ValidateCanIDApp, where it is
-    ''' compared with 262143.
+    ''' The extended prefix of the application's ECU id, which ValidateCanIDApp now keeps in App_CAN_Id_Base_Old
+    ''' (Formattazione compares it with the PC id's).
     ''' </summary>
     Private OwOOtgxiH42 As Integer
 
@@ -299,11 +299,11 @@ Partial Friend Class frmDeviceEditor
                     Else
                         CanID_int = CInt(ValTollerante_EsaDecSeparatori((Txt)))
                         If DeviceSettingsList(DeviceKey).App_Extended_CAN_Id_Flag = True Then
-                            EstrapolaDatiDaIdEstesoSingolo(CanID_int, ExtendedID, OwOOtgxiH42)
+                            EstrapolaDatiDaIdEstesoSingolo(CanID_int, ExtendedID, App_CAN_Id_Base_Old)
                             ' Extended ids are checked on the value EstrapolaDatiDaIdEstesoSingolo
-                            ' puts in OwOOtgxiH42, which must not exceed 262143. The standard id
+                            ' puts in App_CAN_Id_Base_Old, which must not exceed 262143. The standard id
                             ' is taken as given.
-                            Completo = (OwOOtgxiH42 <= 262143)
+                            Completo = (App_CAN_Id_Base_Old <= 262143)
                         Else
                             ExtendedID = CanID_int
                         End If
