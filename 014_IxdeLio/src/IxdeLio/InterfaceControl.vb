@@ -6,6 +6,12 @@ Partial Public Class InterfaceControl
     Private Sub _Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' Texts come from the editor form's language section, not this control's name.
         Carico_lingua_form(SharedVars.ApplicationMenu, SharedVars.Extern_LinguaSel, Me, "frmDeviceEditor", True)
+        ' The samples show the device's colours (TabCan).
+        Dim riga As DataRow = DeviceDataSet.Tables("TabCan").Rows(0)
+        nametxt.ForeColor = GetNETColorFromInt(CInt(riga("ColoreTestoMisure")))
+        nametxt.BackColor = GetNETColorFromInt(CInt(riga("ColoreSfondoMisure")))
+        valuetxt.ForeColor = GetNETColorFromInt(CInt(riga("ColoreTestoValori")))
+        valuetxt.BackColor = GetNETColorFromInt(CInt(riga("ColoreSfondoValori")))
     End Sub
 
     Public Sub New()

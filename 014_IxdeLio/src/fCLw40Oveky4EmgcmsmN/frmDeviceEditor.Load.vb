@@ -38,6 +38,10 @@ Partial Friend Class frmDeviceEditor
             pannello.Visible = True
         Next
         GestionePaginaDatalogger()
+        ' The interface page (the second custom page, its panel switched with expert mode): the device's display colours.
+        CustomTabPage2 = New TabPage(GetLangItem(Name, "TAB_INTERFACE", Nothing))
+        CustomTabPage2.Controls.Add(New IxdeLio.InterfaceControl With {.Dock = DockStyle.Fill, .Enabled = ExpertModeActive})
+        MainTabs.TabPages.Add(CustomTabPage2)
         MainTabs.SelectedIndex = 0
     End Sub
 
