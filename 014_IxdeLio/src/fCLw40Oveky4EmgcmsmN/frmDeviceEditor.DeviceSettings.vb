@@ -47,9 +47,10 @@ Partial Friend Class frmDeviceEditor
         DeviceProperties.Get_Properties_ByDeviceName(SharedVars.ECTDevicesXMLClassObj, ECTCommObj, New List(Of String), False, modified, False, False, DeviceDataSet, False, DeviceFileName, DeviceKey)
     End Sub
 
-    ''' <summary>The grid of the device's further CAN ids, one row of CAN_Id_List each (none when the device has no such table).</summary>
+    ''' <summary>The grid of the device's further CAN ids, one row of CAN_Id_List each, shown while the device has that table (the special functions' multi-device switch).</summary>
     Public Sub CanIDs()
         IDGrid.Rows.Clear()
+        IDListLayout.Visible = DeviceDataSet.Tables.Contains("CAN_Id_List")
         If DeviceDataSet.Tables.Contains("CAN_Id_List") Then
             For Each row As DataRow In DeviceDataSet.Tables("CAN_Id_List").Rows
                 Dim efiId As Integer = CInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori(CStr(row("ToEcu_App_CAN_Id")), False) / 8)

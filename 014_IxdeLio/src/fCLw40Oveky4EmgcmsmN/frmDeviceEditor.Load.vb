@@ -38,9 +38,16 @@ Partial Friend Class frmDeviceEditor
             pannello.Visible = True
         Next
         GestionePaginaDatalogger()
-        ' The interface page (the second custom page, its panel switched with expert mode): the device's display colours.
-        CustomTabPage2 = New TabPage(GetLangItem(Name, "TAB_INTERFACE", Nothing))
-        CustomTabPage2.Controls.Add(New IxdeLio.InterfaceControl With {.Dock = DockStyle.Fill, .Enabled = ExpertModeActive})
+        ' The interface page: the device's display colours.
+        Dim interfaccia As New TabPage(GetLangItem(Name, "TAB_INTERFACE", Nothing))
+        interfaccia.Controls.Add(New IxdeLio.InterfaceControl With {.Dock = DockStyle.Fill})
+        MainTabs.TabPages.Add(interfaccia)
+        ' The memory download's page (the second custom page, its panel switched with expert mode) on the device's download addresses.
+        Dim download As New IxdeLio.MemoryDownloadControl With {.Dock = DockStyle.Fill, .Enabled = ExpertModeActive}
+        MemoryDownloadNavigatorBindingSource = New BindingSource(DeviceDataSet, "TabDownloadAddresses")
+        download.MemoryDownloadNavigator.BindingSource = MemoryDownloadNavigatorBindingSource
+        CustomTabPage2 = New TabPage(GetLangItem(Name, "TAB_MEMORYDOWNLOAD", Nothing))
+        CustomTabPage2.Controls.Add(download)
         MainTabs.TabPages.Add(CustomTabPage2)
         MainTabs.SelectedIndex = 0
     End Sub
@@ -140,7 +147,13 @@ Partial Friend Class frmDeviceEditor
     Private Sub GestioneLimitazioneBaseIDProtocolli()
     End Sub
 
+    ''' <summary>The download addresses (TabDownloadAddresses, which the programmer's memory download offers) with every column the memory download's page edits.</summary>
     Private Sub VerificaStrutturaMemoryDownload()
+        If Not DeviceDataSet.Tables.Contains("TabDownloadAddresses") Then DeviceDataSet.Tables.Add("TabDownloadAddresses")
+        Dim tabella As DataTable = DeviceDataSet.Tables("TabDownloadAddresses")
+        For Each campo As Object() In {({"Description", 10, ""}), ({"Type", 10, ""}), ({"XA_StartAddress", 10, ""}), ({"Size", 10, "0"}), ({"ASCII", 4, 0}), ({"MaxDownloadBuffer", 4, 8192}), ({"Comparison", 1, False})}
+            If Not tabella.Columns.Contains(CStr(campo(0))) Then tabella.Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo(CStr(campo(0)), CInt(campo(1)), campo(2)))
+        Next
     End Sub
 
     Private Sub verifica_Memory_DownloadMap()
