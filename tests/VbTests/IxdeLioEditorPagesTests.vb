@@ -1,0 +1,161 @@
+Imports System.IO
+Imports System.Reflection
+Imports Xunit
+
+' The device editor's window (IxdeLio2.exe, opened in this process as IxdeLioEditorSaveTests opens it): the general
+' page's CAN ids (the extended id built in frmBits, the multi-device id list), the interface page's colours and the
+' memory download's page, each edited as a user edits it, saved, and read back from the device file.
+<CollectionDefinition("IxdeLioEditorPages", DisableParallelization:=True)>
+Public Class IxdeLioEditorPagesCollection
+End Class
+
+<Collection("IxdeLioEditorPages")>
+Public Class IxdeLioEditorPagesTests
+    Implements IClassFixture(Of IxdeLioData)
+
+    Private Const AnyMember As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance
+    Private ReadOnly data As IxdeLioData
+    Private ReadOnly editor As IxdeLioEditorSaveTests
+
+    Public Sub New(ByVal data As IxdeLioData)
+        Me.data = data
+        editor = New IxdeLioEditorSaveTests(data)
+    End Sub
+
+    Private Function Member(ByVal target As Object, ByVal name As String) As Object
+        Return editor.Member(target, name)
+    End Function
+
+    ''' <summary>A private handler of target called as its control's event calls it.</summary>
+    Private Shared Sub Raise(ByVal target As Object, ByVal handler As String, ByVal sender As Object)
+        target.GetType().GetMethod(handler, AnyMember).Invoke(target, {sender, EventArgs.Empty})
+    End Sub
+
+    ''' <summary>Each time a modal window other than the editor's opens, act on it (from the window loop its dialog runs), once each.</summary>
+    Private Shared Sub OnDialogs(ByVal window As Form, ParamArray acts() As Action(Of Form))
+        Dim timer As New Timer With {.Interval = 100}
+        Dim done As New List(Of Form), n As Integer = 0
+        AddHandler timer.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                       If f IsNot window AndAlso f.Visible AndAlso f.Modal AndAlso Not done.Contains(f) Then
+                                           done.Add(f)
+                                           acts(n)(f)
+                                           n += 1
+                                           If n = acts.Length Then timer.Stop()
+                                           Exit For
+                                       End If
+                                   Next
+                               End Sub
+        timer.Start()
+    End Sub
+
+    ''' <summary>An input box answered with text.</summary>
+    Private Shared Function Answer(ByVal text As String) As Action(Of Form)
+        Return Sub(box As Object)
+                   box.Testo.Text = text
+                   box._comandi_0.PerformClick()
+               End Sub
+    End Function
+
+    Private Function Save(ByVal window As Form, ByVal name As String) As DataSet
+        CType(Member(window, "salvaToolStripMenuItem"), ToolStripItem).PerformClick()
+        window.Close()
+        Dim saved As New DataSet
+        saved.ReadXml(data.DeviceFile(name), XmlReadMode.InferSchema)
+        Return saved
+    End Function
+
+    <Fact>
+    Public Sub AnExtendedApplicationIdIsBuiltInFrmBitsAndSaved()
+        Assert.Equal(0, data.Run("/CREATE BITS 5"))
+        Dim window As Form = editor.OpenWindow("BITS")
+        CType(Member(window, "ExpertMode"), ToolStripItem).PerformClick()
+        ' Extended frame format: frmBits opens on the 18 upper bits all set; bit 28 cleared, OK.
+        OnDialogs(window, Sub(bits As Form)
+                              CType(Member(bits, "X28"), CheckBox).Checked = False
+                              CType(Member(bits, "OK_Button"), Button).PerformClick()
+                          End Sub)
+        CType(Member(window, "CANFRAMEFORMATLIST_APP"), ComboBox).SelectedIndex = 1
+        Dim ecu As TextBox = CType(Member(window, "CanIDBaseToEcu_App"), TextBox)
+        Dim pc As TextBox = CType(Member(window, "CanIDBaseToPC_App"), TextBox)
+        Assert.Equal({"0xFFFF828", "0xFFFF809"}, {ecu.Text, pc.Text})
+        ' Both ids share the extended prefix, so both are valid; a PC id of another prefix marks both red.
+        Assert.Equal({Color.White, Color.White}, {ecu.BackColor, pc.BackColor})
+        pc.Text = "0x7FF809"
+        Assert.Equal({Color.Red, Color.Red}, {ecu.BackColor, pc.BackColor})
+        pc.Text = "0xFFFF809"
+        Assert.Equal(Color.White, ecu.BackColor)
+        Dim ids As DataRow = Save(window, "BITS").Tables("CAN_Id").Rows(0)
+        Assert.Equal({"true", "0xFFFF828", "0xFFFF809"}, {ids("App_Extended_CAN_Id_Flag"), ids("ToEcu_App_CAN_Id"), ids("App_CAN_Id")})
+    End Sub
+
+    <Fact>
+    Public Sub AMultiDeviceIdAddedInTheGeneralPagesListIsSaved()
+        Assert.Equal(0, data.Run("/CREATE MULTI 5"))
+        Dim window As Form = editor.OpenWindow("MULTI")
+        Dim list As Control = CType(Member(window, "IDListLayout"), Control)
+        Assert.False(list.Visible)
+        ' Expert mode, special tables: the multi-device switch gives the device its CAN-id list, shown on the general page.
+        CType(Member(window, "ExpertMode"), ToolStripItem).PerformClick()
+        OnDialogs(window, Sub(functions As Form)
+                              Raise(functions, "MultiDevicePictureBox_Click", Nothing)
+                              functions.Close()
+                          End Sub)
+        CType(Member(window, "SpeTabManToolStripMenuItem"), ToolStripItem).PerformClick()
+        Assert.True(list.Visible)
+        ' + asks the four ids; the device's own application id (0x28) is refused and asked again.
+        OnDialogs(window, Answer("0x28"), Answer("0x30"), Answer("0x31"), Answer("0x40"), Answer("0x41"))
+        CType(Member(window, "AddID"), Button).PerformClick()
+        Assert.Equal("6 (0x6)", CType(Member(window, "IDGrid"), DataGridView).Rows(0).Cells("APP_EFI_ID").Value)
+        Dim ids As DataRow = Save(window, "MULTI").Tables("CAN_Id_List").Rows.Cast(Of DataRow).Single()
+        Assert.Equal({"0x30", "0x31", "0x40", "0x41"}, {ids("ToEcu_App_CAN_Id"), ids("App_CAN_Id"), ids("ToEcu_Kernel_CAN_Id"), ids("Kernel_CAN_Id")})
+    End Sub
+
+    <Fact>
+    Public Sub AColourPickedInTheInterfacePageIsSaved()
+        Assert.Equal(0, data.Run("/CREATE COLOURS 4"))
+        Dim window As Form = editor.OpenWindow("COLOURS")
+        Dim tabs As TabControl = CType(Member(window, "MainTabs"), TabControl)
+        tabs.SelectedTab = tabs.TabPages.Cast(Of TabPage).Single(Function(p) p.Controls.Count > 0 AndAlso p.Controls(0).GetType().Name = "InterfaceControl")
+        Application.DoEvents()
+        Dim colours As Control = tabs.SelectedTab.Controls(0)
+        Dim value As Label = CType(Member(colours, "valuetxt"), Label)
+        ' The sample shows the device's colours; the value's background picked in the colour dialog.
+        Assert.Equal(Color.White.ToArgb(), value.BackColor.ToArgb())
+        OnDialogs(window, Sub(dialog As Form)
+                              CType(Member(colours, "dlgColor"), ColorDialog).Color = Color.Yellow
+                              dialog.DialogResult = DialogResult.OK
+                          End Sub)
+        CType(Member(colours, "ColoreValoreBack"), Button).PerformClick()
+        Assert.Equal(Color.Yellow.ToArgb(), value.BackColor.ToArgb())
+        Dim device As DataRow = Save(window, "COLOURS").Tables("TabCan").Rows(0)
+        Assert.Equal({"0", "16777215", "0", CStr(&HFFFF)}, {device("ColoreTestoMisure"), device("ColoreSfondoMisure"), device("ColoreTestoValori"), device("ColoreSfondoValori")})
+    End Sub
+
+    <Fact>
+    Public Sub ADownloadAddressAddedInTheMemoryDownloadPageIsSaved()
+        Assert.Equal(0, data.Run("/CREATE DUMP 6"))
+        Dim window As Form = editor.OpenWindow("DUMP")
+        Dim page As TabPage = CType(Member(window, "CustomTabPage2"), TabPage)
+        CType(Member(window, "MainTabs"), TabControl).SelectedTab = page
+        Application.DoEvents()
+        Dim download As Control = page.Controls(0)
+        ' The page is edited in expert mode.
+        Assert.False(download.Enabled)
+        CType(Member(window, "ExpertMode"), ToolStripItem).PerformClick()
+        Assert.True(download.Enabled)
+        CType(Member(download, "BindingNavigatorAddNewItem"), ToolStripItem).PerformClick()
+        Dim size As TextBox = CType(Member(download, "Value_Size"), TextBox)
+        ' A size that is no whole number above 0 is marked red.
+        size.Text = "0"
+        Assert.Equal(Color.Red, size.BackColor)
+        For Each field As String() In {({"Value_Description", "Calibration"}), ({"Value_Type", "CAL"}), ({"Value_XA_StartAddress", "0x4000"}), ({"Value_Size", "256"})}
+            Dim box As TextBox = CType(Member(download, field(0)), TextBox)
+            box.Text = field(1)
+            Raise(download, field(0) & "_LostFocus", box)
+        Next
+        Assert.Equal(Color.White, size.BackColor)
+        Dim address As DataRow = Save(window, "DUMP").Tables("TabDownloadAddresses").Rows.Cast(Of DataRow).Single()
+        Assert.Equal({"Calibration", "CAL", "0x4000", "256", "8192"}, {address("Description"), address("Type"), address("XA_StartAddress"), address("Size"), address("MaxDownloadBuffer")})
+    End Sub
+End Class
