@@ -22,6 +22,8 @@ Public Class MelriZaLogKeysTests
         page.HandlePopupCommand("WINEDITOR_POPUP_TEXT")
         page.HandlePopupCommand("WINEDITOR_POPUP_LOGENABLE")
         Assert.True(MelriZaCommonModule.FormStates(page.FormIndex).LogEnable)
+        ' F10's start opens the log settings window, OK there starts the log.
+        Answer(Sub(window) Click(window, "OK_Button"))
         MelriZa.LogService.StartStop()
         Assert.True(MelriZa.LogService.IsLogging)
         MelriZa.LogService.ToggleLog()

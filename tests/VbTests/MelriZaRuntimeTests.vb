@@ -87,7 +87,7 @@ Public Class MelriZaRuntimeTests
         For i As Integer = 0 To 2
             Dim row As New MelriZa.acquisizione With {.Tempo_Date = start.AddMilliseconds(500 * i)}
             row.init(part.conteggioCanaliLoggati)
-            row.valoriL(1) = CULng(3200 + 400 * i)
+            row.valoriL(0) = CULng(3200 + 400 * i)
             session.SettaDateSessioneEparte(row)
             part.WriteBinaryDataToCurrentPart(row)
         Next

@@ -147,10 +147,35 @@ Public Module LogService
         Return If(MelriZaCommonModule.FormStates Is Nothing, -1, UBound(MelriZaCommonModule.FormStates))
     End Function
 
+    ' The settings section of a mode, where frmLog saves its settings and the log its folder.
+    Private Function Section(ByVal mode As LogModeEnum) As String
+        Return If(mode = LogModeEnum.FIXEDAREA, "BackGroundLog", If(mode = LogModeEnum.MANUAL, "ManualLog", "Log"))
+    End Function
+
     Private Function StartLog(ByVal mode As LogModeEnum) As LogClass
-        Dim logger As New LogClass(mode, mode.ToString())
+        Dim logger As New LogClass(mode, Section(mode))
         logger.Gestione_Log_Start(MemIOArr(mode), 0, LastWindow())
         Return logger
+    End Function
+
+    ''' <summary>
+    ''' A log of the mode set up in its settings window (frmLog), kept in the mode's window field:
+    ''' OK saves the settings and starts the log (the mode's active flag); Cancel, which clears
+    ''' the field, or a close leave it unstarted (Nothing).
+    ''' </summary>
+    Private Function SetUpLog(ByVal mode As LogModeEnum, ByRef window As Form, ByRef exists As Boolean, ByRef active As Boolean) As LogClass
+        Dim logger As New LogClass(mode, Section(mode))
+        active = False
+        window = New frmLog(logger)
+        exists = True
+        IsFormOpen = True
+        window.ShowDialog(AppContext.AppContext.MainForm)
+        window?.Dispose()
+        window = Nothing
+        exists = False
+        If active Then Return logger
+        logger.Dispose()
+        Return Nothing
     End Function
 
     Private Sub EndLog(ByRef logger As LogClass)
@@ -179,8 +204,8 @@ Public Module LogService
         If IsLogging Then
             StopLogging(False)
         Else
-            PrimaryLogger = StartLog(LogModeEnum.GENERAL)
-            IsLogging = True
+            PrimaryLogger = SetUpLog(LogModeEnum.GENERAL, LogFormEnabled, LogFormEnabledExist, GeneralLogActive)
+            IsLogging = PrimaryLogger IsNot Nothing
         End If
         RefreshLogIndicators()
     End Sub
@@ -189,8 +214,8 @@ Public Module LogService
         If IsFixedAreaLogging Then
             StopLogging(True)
         Else
-            SecondaryLogger = StartLog(LogModeEnum.FIXEDAREA)
-            IsFixedAreaLogging = True
+            SecondaryLogger = SetUpLog(LogModeEnum.FIXEDAREA, BackGroundLogEnabled, BackGroundLogEnabledExist, FixedAreaLogActive)
+            IsFixedAreaLogging = SecondaryLogger IsNot Nothing
         End If
         RefreshLogIndicators()
     End Sub
@@ -203,6 +228,7 @@ Public Module LogService
         Else
             EndLog(PrimaryLogger)
             IsLogging = False
+            MarkerActive = False
             StopRecording()
         End If
         RefreshLogIndicators()
@@ -221,8 +247,8 @@ Public Module LogService
     ''' <summary>The manual log: the first click starts it, each row is written on request.</summary>
     Public Sub ClickButtonManual()
         If Not IsManualLogging Then
-            ManualLogger = StartLog(LogModeEnum.MANUAL)
-            IsManualLogging = True
+            ManualLogger = SetUpLog(LogModeEnum.MANUAL, FormGestioneLogFileManualeRec, FormGestioneLogFileManualeRecExist, ManualLogActive)
+            IsManualLogging = ManualLogger IsNot Nothing
         End If
         RefreshLogIndicators()
     End Sub
@@ -236,11 +262,12 @@ Public Module LogService
         If IsManualLogging Then manualRowRequested = True
     End Sub
 
-    ''' <summary>Run and Stop: every log enabled in the settings starts, or every log stops.</summary>
+    ''' <summary>Run and Stop: every log its settings window started once starts again with those settings, or every log stops.</summary>
     Public Sub BTRUn()
-        If GeneralLogActive And Not IsLogging Then ToggleLog()
-        If FixedAreaLogActive And Not IsFixedAreaLogging Then ToggleLogFixedArea()
-        If ManualLogActive And Not IsManualLogging Then ClickButtonManual()
+        If GeneralLogActive And Not IsLogging Then PrimaryLogger = StartLog(LogModeEnum.GENERAL) : IsLogging = True
+        If FixedAreaLogActive And Not IsFixedAreaLogging Then SecondaryLogger = StartLog(LogModeEnum.FIXEDAREA) : IsFixedAreaLogging = True
+        If ManualLogActive And Not IsManualLogging Then ManualLogger = StartLog(LogModeEnum.MANUAL) : IsManualLogging = True
+        RefreshLogIndicators()
     End Sub
 
     Public Sub STSTOP()
@@ -256,9 +283,9 @@ Public Module LogService
         If IsFixedAreaLogging Then StopLogging(True)
     End Sub
 
-    ''' <summary>Insert: the general log's next row carries a marker.</summary>
+    ''' <summary>Insert: the general log's MARKER column (On/Off) turns on, and off at the next Insert.</summary>
     Public Sub InsertMarker()
-        If IsLogging Then MarkerActive = True
+        MarkerActive = IsLogging And Not MarkerActive
     End Sub
 
     ''' <summary>Space: a snapshot of the windows as a log of one row.</summary>

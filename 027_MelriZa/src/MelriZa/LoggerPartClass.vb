@@ -59,24 +59,24 @@ Public Class LoggerPartClass
         End Set
     End Property
 
-    ' The row being filled, indexed from 1 like acquisizione's arrays.
+    ' The row being filled, one value a channel from 0 like acquisizione's arrays.
     Public ReadOnly Property Temp_ValoriDECU As Double()
         Get
-            If decu.Length <= conteggioCanaliLoggati Then ReDim Preserve decu(conteggioCanaliLoggati)
+            If decu.Length < conteggioCanaliLoggati Then ReDim Preserve decu(conteggioCanaliLoggati - 1)
             Return decu
         End Get
     End Property
 
     Public ReadOnly Property Temp_ValoriL As ULong()
         Get
-            If valL.Length <= conteggioCanaliLoggati Then ReDim Preserve valL(conteggioCanaliLoggati)
+            If valL.Length < conteggioCanaliLoggati Then ReDim Preserve valL(conteggioCanaliLoggati - 1)
             Return valL
         End Get
     End Property
 
     Public ReadOnly Property Temp_ValoriS As String()
         Get
-            If valS.Length <= conteggioCanaliLoggati Then ReDim Preserve valS(conteggioCanaliLoggati)
+            If valS.Length < conteggioCanaliLoggati Then ReDim Preserve valS(conteggioCanaliLoggati - 1)
             Return valS
         End Get
     End Property
@@ -98,10 +98,10 @@ Public Class LoggerPartClass
         For i = 0 To Channels.Rows.Count - 1
             Dim ch = Channels.Rows(i)
             Dim size = CInt(ch("Size"))
-            Dim raw As ULong = If(i + 1 <= row.valoriL.GetUpperBound(0), row.valoriL(i + 1), 0UL)
+            Dim raw As ULong = row.valoriL(i)
             DataBlockBinaryWriter.Write(BitConverter.GetBytes(raw), 0, size)
             If CBool(ch("IsFloat")) Then
-                eng(i) = row.valoriDECU(i + 1)
+                eng(i) = row.valoriDECU(i)
             Else
                 eng(i) = New GallaNor.ScaleConverter(ch).Bintoing_X(raw, size, CBool(ch("Signed")))
             End If

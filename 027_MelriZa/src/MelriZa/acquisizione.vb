@@ -10,9 +10,9 @@ Public Class acquisizione
     Public valoriS() As String
 
     Public Sub init(ByVal conteggioCanali As Integer)
-        ReDim valoriDECU(conteggioCanali)
-        ReDim valoriL(conteggioCanali)
-        ReDim valoriS(conteggioCanali)
+        ReDim valoriDECU(conteggioCanali - 1)
+        ReDim valoriL(conteggioCanali - 1)
+        ReDim valoriS(conteggioCanali - 1)
     End Sub
 End Class
 End Namespace

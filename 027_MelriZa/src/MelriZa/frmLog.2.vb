@@ -11,7 +11,7 @@ Namespace MelriZa
 Partial Public Class frmLog
     Inherits System.Windows.Forms.Form
 
-    Private Sub LoadLogForm(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub LoadLogForm(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         'Carica lingua
         Carico_lingua_form(AppContext.AppContext.LanguageData, OperatorName, Me, "frmLog", True)
@@ -163,7 +163,7 @@ Partial Public Class frmLog
 
     End Sub
 
-    Private Sub HandleEscapeKey(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub HandleEscapeKey(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
 
         Dim key = e.KeyCode
         Select Case key
