@@ -119,6 +119,10 @@ Public Class MelriZaRuntimeTests
             Dim mdf As String = IO.Path.Combine(folder, "RUN.MDF")
             Assert.True(session.ScriviFileBinarioComplessivo(ebl))
             Assert.True(session.ScriviFileMDFComplessivo(mdf))
+            ' The MDF 3.30 identification block: file and format id, program id, version number 330.
+            Dim header As Byte() = IO.File.ReadAllBytes(mdf).Take(64).ToArray()
+            Assert.Equal("MDF     3.30    DAQLOG  ", Text.Encoding.ASCII.GetString(header, 0, 24))
+            Assert.Equal(330US, BitConverter.ToUInt16(header, 28))
 
             For Each file As String In {ebl, mdf}
                 Dim part As ElneTix.PartClass = OpenLog(file)
