@@ -26,7 +26,9 @@ Public Class MelriZaMainWindow
         AppContext.AppContext.GridFilterService = New TalvaLor.CalibrationModifier(Nothing, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), MelriZa.StartupModule.ApplicationID)
         AppContext.AppContext.Devices = TalvaLor.EvneZa.GetIps(False)
         MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
-        Dim main As New MelriZa.frmMDI()
+        ' The program's own main window, My.Forms.frmMDI, which the modules also name by its class.
+        Dim forms As Object = GetType(MelriZa.frmMDI).Assembly.GetType("My.MyProject").GetProperty("Forms", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing)
+        Dim main As MelriZa.frmMDI = CType(forms.GetType().GetProperty("frmMDI").GetValue(forms), MelriZa.frmMDI)
         main.Show()
         Application.DoEvents()
     End Sub

@@ -153,6 +153,7 @@ Module ActiveWindowProvider
         ' The page's status bar and the window list, as the opening of a page leaves them.
         App.DeviceStatus.CalibrationTools.RefreshWindowControls(slot)
         App.DeviceStatus.CalibrationTools.UpdateWindowMenu()
+        App.DeviceStatus.CalibrationTools.UpdateCommandVisibility()
         MelriZaCommonModule.FormStates(slot).FLAG_FRMWINEDITOR_CARICATA_COMPLETAMENTE = True
         Return slot
     End Function

@@ -55,7 +55,7 @@ Module StartupModule
     End Function
 
     ''' <summary>The options the options form (frmSetCom) saved in the profile and the program's settings, read back at the start.</summary>
-    Private Sub LoadOptions()
+    Friend Sub LoadOptions()
         MelriZaCommonModule.LearnEnabled = ProfileSetting("Learn", "Enabled", 0)
         MelriZaCommonModule.DisplayPreviewEnable = ProfileSetting("DisplayPreviewImage", "Enabled", 0)
         MelriZaCommonModule.DisplayPreviewImageMaxSize = ProfileSetting("DisplayPreviewImage", "MaxSize", 150)

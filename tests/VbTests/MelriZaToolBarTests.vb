@@ -1,0 +1,151 @@
+Imports System.IO
+Imports Xunit
+Imports App.KnobControl
+Imports MainWindow
+Imports W7kHE9rWcbWLx9JQ3mTM
+
+' 027 MelriZa, the display program: the main window's tool bar and keys (the communication line,
+' the knobs F4, Ctrl+Tab between pages) and the options form, its settings read at the next start.
+Public Class MelriZaToolBarTests
+    Implements IDisposable, IClassFixture(Of MelriZaMainWindow)
+
+    Private ReadOnly Main As MelriZa.frmMDI = AppContext.AppContext.MainForm
+
+    Public Sub New(ByVal start As MelriZaMainWindow)
+        Environment.CurrentDirectory = Directory.CreateDirectory(Path.Combine(start.DataDir, Guid.NewGuid().ToString("N"))).FullName
+        AppContext.AppContext.ExportDataWindowEnabled = True
+        MelriZaCommonModule.FormStates = {New MelriZa.DisplayFormStateClass()}
+        MelriZaCommonModule.ControlCache.Clear()
+        App.DeviceStatus.CalibrationTools.currentActivePageNO = -1
+        AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, Nothing, AppContext.AppContext.AlterDeviceMode, "TEST", False, False, False)
+    End Sub
+
+    ' The line closed and the pages closed, their changes dropped, for the tests that follow.
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ApplicationRuntime.PollingModule.StopCommunication()
+        For i As Integer = 0 To UBound(MelriZaCommonModule.FormStates)
+            If MelriZaCommonModule.FormStates(i).Loaded AndAlso MelriZaCommonModule.ItemControllers(i) IsNot Nothing Then
+                MelriZaCommonModule.ItemControllers(i).Modified = False
+                MelriZaCommonModule.ItemControllers(i).OnFormClosing(Nothing, New FormClosingEventArgs(CloseReason.UserClosing, False))
+            End If
+        Next
+        App.DeviceStatus.CalibrationTools.currentActivePageNO = -1
+        Environment.CurrentDirectory = Path.GetDirectoryName(Environment.CurrentDirectory)
+    End Sub
+
+    ' The main window's update ticks (its timer) until the line is in the state asked; a request waits for the next tick.
+    Private Shared Function TickUntilLine(ByVal online As Boolean) As Boolean
+        For tick As Integer = 1 To 50
+            MainWindowModule.RunUpdateCycle()
+            If MelriZaCommonModule.IsGridVisible = online Then Return True
+            Threading.Thread.Sleep(20)
+        Next
+        Return False
+    End Function
+
+    <Fact>
+    Public Sub CommunicationLineButtonSwitchesTheLineAndThePolling()
+        Assert.False(MelriZaCommonModule.IsGridVisible)
+        Main.CommunicationLine.PerformClick()
+        ' Pressed once until the next tick has carried the request out.
+        Assert.False(Main.CommunicationLineEnabled)
+        Assert.True(TickUntilLine(True))
+        Assert.True(AppContext.AppContext.Devices(0).Connected)
+        Assert.True(Main.CommunicationLineEnabled)
+        MainWindowModule.RunUpdateCycle()
+        Assert.Equal(ApplicationRuntime.PollingModule.GetFastPollPeriod(), MainWindowModule.UpdateIntervalMs)
+        ' On line, a page opened shows the knob and alarm commands.
+        MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        Assert.True(Main.PotCommandVisible)
+        Assert.True(Main.AlarmCommand.Visible)
+
+        Main.CommunicationLine.PerformClick()
+        Assert.True(TickUntilLine(False))
+        Assert.False(AppContext.AppContext.Devices(0).Connected)
+        Assert.Equal(4S, ApplicationRuntime.PollingModule.CommState)
+        MainWindowModule.RunUpdateCycle()
+        Assert.Equal(ApplicationRuntime.PollingModule.SetSlowPollPeriod(), MainWindowModule.UpdateIntervalMs)
+    End Sub
+
+    <Fact>
+    Public Sub F4AndTheKnobButtonSwitchTheKnobsWhileAPageIsOpen()
+        KnobController.IsCommunicating = False
+        ' No page open: the function keys do nothing.
+        MainWindowModule.HandleKeyDown(Main, New KeyEventArgs(Keys.F4))
+        Assert.False(KnobController.IsCommunicating)
+
+        MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        ' The keys' 100 ms repeat guard.
+        Threading.Thread.Sleep(150)
+        MainWindowModule.HandleKeyDown(Main, New KeyEventArgs(Keys.F4))
+        Assert.True(KnobController.IsCommunicating)
+        Assert.EndsWith(": On", Main.PotCommandText)
+        Main.PotCommand.PerformClick()
+        Assert.False(KnobController.IsCommunicating)
+        Assert.False(Main.PotCommandText.EndsWith(": On"))
+    End Sub
+
+    <Fact>
+    Public Sub CtrlTabShowsTheNextTabsPageAndWrapsToTheFirstTab()
+        Dim strip As DevComponents.DotNetBar.SuperTabStrip = MainWindowModule.MainTabStrip
+        Dim tabs As New List(Of DevComponents.DotNetBar.SuperTabItem)
+        Dim pages As New List(Of Integer)
+        Try
+            ' Two tabs, a page on each, as the workspace lays them out.
+            For Each name As String In {"ONE", "TWO"}
+                Dim tab As New DevComponents.DotNetBar.SuperTabItem With {.Name = name, .Text = name}
+                tabs.Add(tab)
+                strip.Tabs.Add(tab)
+                AppContext.AppContext.AddPageContainer(name)
+                strip.SelectedTab = tab
+                pages.Add(MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE" & name))
+            Next
+            strip.SelectedTab = tabs(0)
+            MainWindowModule.AdvanceToNextTab()
+            Assert.Equal("TWO", MelriZa.ActiveWindowProvider.GetActivePageKey())
+            Assert.False(MelriZaCommonModule.ItemControllers(pages(0)).Shown)
+            Assert.True(MelriZaCommonModule.ItemControllers(pages(1)).Shown)
+            ' From the last tab to the first.
+            MainWindowModule.AdvanceToNextTab()
+            Assert.Same(strip.Tabs(0), strip.SelectedTab)
+        Finally
+            For Each item As DevComponents.DotNetBar.SuperTabItem In tabs
+                strip.Tabs.Remove(item)
+            Next
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub OptionsSavedAreReadAtTheNextStart()
+        ' The profile the options are kept in, as the data folder ships it.
+        Dim profile As String = Path.Combine("User", "DEFAULT.USR")
+        Directory.CreateDirectory(profile)
+        File.Copy(Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "USER", "DEFAULT.USR", "DEFAULT.PDBX"), Path.Combine(profile, "DEFAULT.PDBX"))
+        Dim previous() As Integer = {MelriZaCommonModule.LearnEnabled, KnobController.ConnectionMode, KnobController.TcpPort}
+        ClientHelpers.ClientUtilityModule.LastDeviceName = "DEFAULT"
+        Try
+            For Each port As String In {"5000", "80"}
+                Using options As New MelriZa.frmSetCom()
+                    options.Show()
+                    options.learnEnable.Checked = True
+                    options.tcptype.Checked = True
+                    options.TCPPORT.Text = port
+                    options.ButtonOk.PerformClick()
+                End Using
+                ' The next start, with the values the program starts with.
+                MelriZaCommonModule.LearnEnabled = 0
+                KnobController.ConnectionMode = 0
+                KnobController.TcpPort = 0
+                MelriZa.StartupModule.LoadOptions()
+                Assert.Equal(1, MelriZaCommonModule.LearnEnabled)
+                Assert.Equal(1, KnobController.ConnectionMode)
+                ' A port outside 1024-49151 is kept as the knob box's 2020.
+                Assert.Equal(If(port = "80", 2020, 5000), KnobController.TcpPort)
+            Next
+        Finally
+            MelriZaCommonModule.LearnEnabled = previous(0)
+            KnobController.ConnectionMode = previous(1)
+            KnobController.TcpPort = previous(2)
+        End Try
+    End Sub
+End Class
