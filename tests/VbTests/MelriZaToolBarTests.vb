@@ -148,4 +148,27 @@ Public Class MelriZaToolBarTests
             KnobController.TcpPort = previous(2)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub SearchBoxSelectsTheControlWhoseTitleMatches()
+        ' Two texts on a page, as the editor's popup places them; one titled RPM.
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        For Each point As Point In {New Point(43, 21), New Point(91, 61)}
+            page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, point.X, point.Y, 0))
+            page.HandlePopupCommand("WINEDITOR_POPUP_TEXT")
+        Next
+        Dim texts As List(Of TalvaLor.CtrlWinClass) = MelriZaCommonModule.ControlCache(page.FormIndex).Values.OrderBy(Function(c) c.posx).ToList()
+        texts(1).CustomTitle = "RPM"
+        Dim found As Boolean
+        For Each pattern As String In {"rp*", "text"}
+            MainWindowModule.SearchControls(pattern, New KeyEventArgs(Keys.Enter), found)
+            Assert.True(found)
+            Assert.Equal({pattern = "text", pattern = "rp*"}, texts.Select(Function(c) c.Selected).ToArray())
+        Next
+        ' No control matches: nothing found, the selection kept.
+        MainWindowModule.SearchControls("SPEED", New KeyEventArgs(Keys.Enter), found)
+        Assert.False(found)
+        Assert.True(texts(0).Selected)
+    End Sub
 End Class
