@@ -20,9 +20,9 @@ Namespace DeviceVersionLoader
             ApplicationRuntime.PollingModule.WaitForPendingWorker()
             Dim windowIndex As Integer = App.DeviceStatus.CalibrationTools.GetActiveWindowIndex()
             If windowIndex >= 0 Then
-                ' Without a nonzero OffsetY and a calibration device name, nothing is read or
+                ' Without learn enabled in the options and a calibration device name, nothing is read or
                 ' written, but polling is still restored and the checkbox updated.
-                If MelriZaCommonModule.OffsetY <> 0 AndAlso App.DeviceStatus.CalibrationTools.CalibrationDeviceName <> "" Then
+                If MelriZaCommonModule.LearnEnabled <> 0 AndAlso App.DeviceStatus.CalibrationTools.CalibrationDeviceName <> "" Then
                     ' Only enableError is acted on here; statusError and staticTableValue are not
                     ' used by this caller.
                     versionCount = ReadStaticTableAddress(staticTableValue, enableError, statusError)

@@ -254,7 +254,7 @@ Namespace App.DeviceStatus
 
         ''' <summary>
         ''' The learn button is shown only when the grid is visible, a learn database was chosen by
-        ''' SelectLearnDatabase, the catalog allows learn for the F5 display, and OffsetY is 1. In
+        ''' SelectLearnDatabase, the catalog allows learn for the F5 display, and learn is enabled in the options. In
         ''' every other case it is hidden.
         ''' </summary>
         Public Sub UpdateLearnCheckbox()
@@ -269,7 +269,7 @@ Namespace App.DeviceStatus
             End If
 
             If DeviceCatalog.DtbHaTabellaLearnEEnableLearnPerF5Display(CalibrationDeviceName) Then
-                If MelriZaCommonModule.OffsetY = 1 Then
+                If MelriZaCommonModule.LearnEnabled = 1 Then
                     Dim tmpStato As ULong
                     Dim LogColor As Boolean = False
                     Dim NumStates As ULong = 0
