@@ -171,4 +171,68 @@ Public Class MelriZaToolBarTests
         Assert.False(found)
         Assert.True(texts(0).Selected)
     End Sub
+
+    ' Bytes put into and read from the ECU's memory (the ECU stand-in's image file in the temp folder).
+    Private Shared Function EcuMemory(ByVal address As Long, Optional ByVal bytes() As Byte = Nothing) As Byte
+        Using image As New FileStream(Path.Combine(Path.GetTempPath(), "EcbClientDLL-ecu.img"), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
+            image.Seek(address, SeekOrigin.Begin)
+            If bytes IsNot Nothing Then image.Write(bytes, 0, bytes.Length) : Return 0
+            Return CByte(Math.Max(image.ReadByte(), 0))
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub F5CountsTheLearnVersionInTheEcuOnlyWithLearnEnabled()
+        ' A device of the template with a calibration (memory map row) whose learn version counter,
+        ' its enable address, is the static table's entry 0.
+        Dim templateFile As String = Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "Templates", "template.XML")
+        Dim device As New DataSet()
+        device.ReadXml(templateFile, XmlReadMode.ReadSchema)
+        Dim map As DataTable = device.Tables.Add("MemoryMap")
+        For Each column As String In {"Counter", "CalibrationType", "ToDeviceVia", "MaxShutDownTime", "FuelLearnValueSize", "mSecPauseAfterACK"}
+            map.Columns.Add(column, GetType(Integer))
+        Next
+        map.Columns.Add("LearnEnable", GetType(Boolean))
+        For Each column As String In {"XA_EnableAddress", "XA_DefaultStatusAddress", "XA_LearnStartAddress", "XA_FlashStartAddress"}
+            map.Columns.Add(column, GetType(String))
+        Next
+        map.Rows.Add(1, 1, 0, 0, 0, 0, True, "*0", "", "", "")
+        Directory.CreateDirectory(Path.Combine("DEVICE", "ENGINE.DEV"))
+        device.WriteXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
+        AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, Nothing, AppContext.AppContext.AlterDeviceMode, "TEST", False, False, False)
+        ' The ECU: static table at &H1000 (its start at address 0), entry 0 a 1-byte counter at &H2000.
+        EcuMemory(0, {0, 0, &H10, 0})
+        EcuMemory(&H1000, {0, 0, &H20, 0, 1, 0})
+        EcuMemory(&H2000, {0})
+
+        ' A page with a measure of the device, the line open.
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        Dim base, model, name As String
+        base = "" : model = "" : name = ""
+        AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_BaseForm_CompleteForm_Description_FromUnknown("ENGINE", base, model, name)
+        Dim measure As New TalvaLor.CtrlWinClass With {.MyKeyInCollection = App.DeviceStatus.CalibrationTools.BuildTimestampedId(slot, 1), .windowindex = slot, .ID = 1, .tipo = MelriZa.enumDisplayObjectType.TIPO_MISURE, .CtrlAggiornabile = True, .AbilitatoAllaComunicazione = True}
+        measure.DbMis_set(base, model, name)
+        MelriZaCommonModule.ControlCache(slot).Add(measure.ID, measure)
+        MelriZaCommonModule.ItemControllers(slot).BuildControl(measure)
+        ApplicationRuntime.PollingModule.ConnectToServer(AppContext.AppContext.Devices(0))
+        MelriZaCommonModule.IsGridVisible = AppContext.AppContext.Devices(0).Connected
+        App.DeviceStatus.CalibrationTools.SelectLearnDatabase()
+
+        Dim previous As Integer = MelriZaCommonModule.LearnEnabled
+        Try
+            MelriZaCommonModule.LearnEnabled = 0
+            MainWindowModule.HandleKeyDown(Main, New KeyEventArgs(Keys.F5))
+            Assert.Equal(0, EcuMemory(&H2000))
+            MelriZaCommonModule.LearnEnabled = 1
+            For Each expected As Byte In {1, 2, 0}
+                Threading.Thread.Sleep(150)
+                MainWindowModule.HandleKeyDown(Main, New KeyEventArgs(Keys.F5))
+                Assert.Equal(expected, EcuMemory(&H2000))
+            Next
+        Finally
+            MelriZaCommonModule.LearnEnabled = previous
+            ' The learn device is one of this test's folder.
+            App.DeviceStatus.CalibrationTools.CalibrationDeviceName = ""
+        End Try
+    End Sub
 End Class
