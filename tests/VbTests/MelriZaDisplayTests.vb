@@ -35,6 +35,9 @@ Public Class MelriZaMainWindow
 
     Public Sub Dispose() Implements IDisposable.Dispose
         AppContext.AppContext.MainForm.Dispose()
+        ' The program's message window lasts as long as its process: gone with the main window here, so later tests' comm agent sees no tool window.
+        Dim messaging As Reflection.FieldInfo = GetType(MelriZa.frmMDI).Assembly.GetType("MainWindow.MainWindowModule").GetField("_windowMessaging", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
+        CType(messaging.GetValue(Nothing), NativeWindow)?.DestroyHandle()
         Environment.CurrentDirectory = oldDir
         If oldPath IsNot Nothing Then CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", oldPath)
         Directory.Delete(DataDir, True)
