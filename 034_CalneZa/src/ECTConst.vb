@@ -151,11 +151,11 @@ Public Module ECTConst
         INFO_CALIBRATION_MAPS = 105
     End Enum
 
-    ''' <summary>Kinds of calibration element, by the code the device files give them.</summary>
+    ''' <summary>Kinds of calibration element: the display codes of their controls (Informations), which a calibration page keeps as its List.</summary>
     Public Enum ObjectElementTipoElementoApplicativo
-        eTEA_520_Calibrazioni = 520
-        eTEA_530_Curve_Calibrate = 530
-        eTEA_540_Mappe_Calibrate = 540
+        eTEA_520_Calibrazioni = 103
+        eTEA_530_Curve_Calibrate = 104
+        eTEA_540_Mappe_Calibrate = 105
     End Enum
 
     Public Enum SoftwareCategory

@@ -1673,7 +1673,7 @@ Public Module EvneZa
     End Function
 
     ''' <summary>
-    ''' Among same-folder files with the same base name and extension .WDB, .CDB or .XML in any
+    ''' Among same-folder files with the same base name and extension .WDB, .CDB, .XML or .WDBX (a page's XML) in any
     ''' case, returns the one written last. With no candidate, or no folder, the input path is
     ''' returned unchanged. Ties keep the first file listed.
     ''' </summary>
@@ -1690,11 +1690,12 @@ Public Module EvneZa
             ' This is the earliest Windows file time, so any real timestamp is later.
             Dim dataUltima As New DateTime(1601, 1, 1)
             For Each fileTrovato In elencoFile
-                If System.IO.Path.GetExtension(fileTrovato.Name).ToUpper = ".WDB" Or System.IO.Path.GetExtension(fileTrovato.Name).ToUpper = ".CDB" Or System.IO.Path.GetExtension(fileTrovato.Name).ToUpper = ".XML" Then
+                If System.IO.Path.GetExtension(fileTrovato.Name).ToUpper = ".WDB" Or System.IO.Path.GetExtension(fileTrovato.Name).ToUpper = ".CDB" Or System.IO.Path.GetExtension(fileTrovato.Name).ToUpper = ".XML" Or System.IO.Path.GetExtension(fileTrovato.Name).ToUpper = ".WDBX" Then
                     Dim dataFile As DateTime = System.IO.File.GetLastWriteTime(cartella & "\" & fileTrovato.Name)
                     If dataFile > dataUltima Then
                         dataUltima = dataFile
-                        ultimoFile = fileTrovato.FullName
+                        ' In the caller's form of the folder (relative stays relative: the callers upper-case it).
+                        ultimoFile = cartella & "\" & fileTrovato.Name
                     End If
                 End If
             Next

@@ -54,6 +54,8 @@ Module CalibrationLoader
                                                    MelriZaCommonModule.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset,
                                                    MelriZaCommonModule.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted,
                                                    NomeDevice, Filename)
+        ' The device's key in the ECU node, which the callers look the device up by.
+        CalibrationInfoType.Devicename = Filename
         AppContext.AppContext.Devices(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(MelriZaCommonModule.IsGridVisible, Filename, True, True)
         CalibrationInfoType.ContenutoCampoPerAperturaMappa = AppContext.AppContext.Devices(0).ECTCommObj.ContenutoCampoGetPassSt(MelriZaCommonModule.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)
         CalibrationInfoType.ContenutoCampoMapDcp = AppContext.AppContext.Devices(0).ECTCommObj.ContenutoCampoCsiFromOpenedDatabase(MelriZaCommonModule.FormStates(windowindex).update_controllo_da_vettore_DbDeviceDiverso.Dataset)

@@ -170,9 +170,17 @@ Module ActiveWindowProvider
             Dim file As String = dialog.FileName
             Dim current As String = IO.Directory.GetCurrentDirectory() & IO.Path.DirectorySeparatorChar
             If file.StartsWith(current) Then file = "." & IO.Path.DirectorySeparatorChar & file.Substring(current.Length)
-            App.DeviceStatus.CalibrationTools.OpenDeviceWindow(file, True, DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, PageOfNewWindow())
+            OpenPageFile(file)
         End Using
     End Sub
+
+    ''' <summary>Opens a page file on the page shown: a calibration page (in its NAME.CWD folder, as save-as and the workspace keep it) as a calibration window, any other as a display page; the window's index, -1 when none.</summary>
+    Public Function OpenPageFile(ByVal file As String) As Integer
+        If IO.Path.GetExtension(IO.Path.GetDirectoryName(file)).ToUpper() = ".CWD" Then
+            Return App.DeviceStatus.CalibrationTools.OpenDatabaseWindow(file, True, DisplayFormStateClass.CONTAINER_TYPE.CALIBRATIONITEMS, PageOfNewWindow())
+        End If
+        Return App.DeviceStatus.CalibrationTools.OpenDeviceWindow(file, True, DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, PageOfNewWindow())
+    End Function
 
     ''' <summary>0 when the ECU answers again after being off line (the line is on), 1 otherwise.</summary>
     Public Function RecoverFromCentralUnitOffline() As Integer

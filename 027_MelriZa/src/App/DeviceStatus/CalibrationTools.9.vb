@@ -33,7 +33,7 @@ Partial Module CalibrationTools
     Private Sub CreateDeviceColumns(ByVal b As DataSet, ByVal e As String)
         b.Tables.Item(e).Columns.Add("DeviceName", Type.GetType("System.String"))
         b.Tables.Item(e).Columns.Add("FactoryName", Type.GetType("System.String"))
-        b.Tables.Item(e).Columns.Add("Address", Type.GetType("System.String"))
+        b.Tables.Item(e).Columns.Add("Address", Type.GetType("System.String")).DefaultValue = ""
         b.Tables.Item(e).Columns.Add("MemorySize", Type.GetType("System.Int32"))
         b.Tables.Item(e).Columns.Add("SourceVarType", Type.GetType("System.Int32"))
         b.Tables.Item(e).Columns.Add("EFIID", Type.GetType("System.Int32"))

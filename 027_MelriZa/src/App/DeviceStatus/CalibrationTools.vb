@@ -974,6 +974,9 @@ Partial Module CalibrationTools
                             realChild) Then
 
             ItemControllers(newFormIndex).SetArrayMovimento()
+            ' The objects read from their device's calibration tables (as the polling reads them once a
+            ' window), so that an array has its table when it is laid out below.
+            ItemControllers(newFormIndex).LoadCalibrationControls(New List(Of String))
 
         End If
 
