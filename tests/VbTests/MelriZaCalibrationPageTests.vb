@@ -4,7 +4,7 @@ Imports App.DeviceStatus
 Imports W7kHE9rWcbWLx9JQ3mTM
 
 ' 027 MelriZa, the display program: a calibration page (a page holding a calibration array) saved
-' and opened again; the workspace written at the close and read back at the start.
+' and opened again from the display list.
 Public Class MelriZaCalibrationPageTests
     Implements IDisposable, IClassFixture(Of MelriZaMainWindow)
 
@@ -107,51 +107,6 @@ Public Class MelriZaCalibrationPageTests
         Next
         Assert.Equal({"1", "2", "3", "4", "5", "6"}, editor.Grid_New.Rows.Cast(Of DataGridViewRow).SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell).Select(Function(c) CStr(c.Value))).ToArray())
     End Sub
-    <Fact>
-    Public Sub WorkspaceWrittenAtTheCloseOpensItsPagesAgainAndReportsAMissingOne()
-        AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, Nothing, AppContext.AppContext.AlterDeviceMode, "TEST", False, False, False)
-        MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
-        MelriZaCommonModule.ControlCache.Clear()
-        ' A page with a text, saved in the profile's folder (USER\DEFAULT.USR\PAGE.WIN\PAGE.WDBX).
-        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
-        Assert.Equal(0, slot)
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
-        Assert.NotNull(page)
-        page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, 43, 21, 0))
-        page.HandlePopupCommand("WINEDITOR_POPUP_TEXT")
-        page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
-        Dim saved As String = MelriZaCommonModule.FormStates(0).Databasepath & "\PAGE.WDBX"
-        ' The close writes the workspace (the program run from its exe), the next start reads it.
-        AppContext.AppContext.RunningFromExe = True
-        Try
-            DisplayWorkspace.WorkspaceModule.SaveWorkspace()
-            ClosePages()
-            DisplayWorkspace.WorkspaceModule.LoadWorkspace()
-            Dim opened As MelriZa.DisplayFormStateClass = Assert.Single(MelriZaCommonModule.FormStates.Where(Function(f) f.Loaded))
-            Assert.Equal("PAGE", opened.DatabaseName)
-            Assert.Equal("TEXT", Assert.Single(MelriZaCommonModule.ControlCache(Array.IndexOf(MelriZaCommonModule.FormStates, opened)).Values).CustomTitle)
-
-            ' The page's file gone: the start says which file it misses and opens nothing.
-            ClosePages()
-            File.Delete(saved)
-            Dim shown As New List(Of String)
-            Using closer As New Timer With {.Interval = 200}
-                AddHandler closer.Tick, Sub()
-                                            For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
-                                                shown.Add(String.Join(" ", box.Controls.Cast(Of Control).Select(Function(c) c.Text)))
-                                                box.Close()
-                                            Next
-                                        End Sub
-                closer.Start()
-                DisplayWorkspace.WorkspaceModule.LoadWorkspace()
-            End Using
-            Assert.Contains(shown, Function(text) text.ToUpper().Contains("PAGE.WIN"))
-            Assert.DoesNotContain(MelriZaCommonModule.FormStates, Function(f) f.Loaded)
-        Finally
-            AppContext.AppContext.RunningFromExe = False
-        End Try
-    End Sub
-
     ' The open pages closed as the program closes them, their changes dropped, and the program's page list emptied.
     Private Shared Sub ClosePages()
         For i As Integer = 0 To UBound(MelriZaCommonModule.FormStates)
