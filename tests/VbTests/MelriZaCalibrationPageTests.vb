@@ -107,6 +107,56 @@ Public Class MelriZaCalibrationPageTests
         Next
         Assert.Equal({"1", "2", "3", "4", "5", "6"}, editor.Grid_New.Rows.Cast(Of DataGridViewRow).SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell).Select(Function(c) CStr(c.Value))).ToArray())
     End Sub
+    <Fact>
+    Public Sub WorkspaceWrittenAtTheCloseOpensItsPagesAgainAndReportsAMissingOne()
+        AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, Nothing, AppContext.AppContext.AlterDeviceMode, "TEST", False, False, False)
+        MelriZaCommonModule.ControlCache.Clear()
+        MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
+        ' A page with a text, saved in the profile's folder (USER\<profile>.USR\PAGE.WIN\PAGE.WDBX).
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, 43, 21, 0))
+        page.HandlePopupCommand("WINEDITOR_POPUP_TEXT")
+        page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
+        Dim saved As String = MelriZaCommonModule.FormStates(0).Databasepath & "\PAGE.WDBX"
+        ' The page opened in the fixed area (no page name); the close writes the workspace (the
+        ' program run from its exe), the next start reads it.
+        ClosePages()
+        Assert.Equal(0, CalibrationTools.OpenDeviceWindow(saved, True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, ""))
+        AppContext.AppContext.RunningFromExe = True
+        ' The messages shown, read and closed as the user would.
+        Dim shown As New List(Of String)
+        Dim closer As New Timer With {.Interval = 200}
+        AddHandler closer.Tick, Sub()
+                                    For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+                                        shown.Add(String.Join(" ", box.Controls.Cast(Of Control).Select(Function(c) c.Text)))
+                                        box.Close()
+                                    Next
+                                End Sub
+        closer.Start()
+        Try
+            DisplayWorkspace.WorkspaceModule.SaveWorkspace()
+            ClosePages()
+            DisplayWorkspace.WorkspaceModule.LoadWorkspace()
+            Assert.Empty(shown)
+            Dim opened As MelriZa.DisplayFormStateClass = Assert.Single(MelriZaCommonModule.FormStates.Where(Function(f) f.Loaded))
+            Assert.Equal("PAGE", opened.DatabaseName)
+            Assert.Equal("TEXT", Assert.Single(MelriZaCommonModule.ControlCache(Array.IndexOf(MelriZaCommonModule.FormStates, opened)).Values).CustomTitle)
+            Assert.Equal("", MelriZaCommonModule.ItemControllers(Array.IndexOf(MelriZaCommonModule.FormStates, opened)).PageKey)
+
+            ' The page's file gone: the start reports it (a message) and opens nothing.
+            ClosePages()
+            File.Delete(saved)
+            shown.Clear()
+            DisplayWorkspace.WorkspaceModule.LoadWorkspace()
+            Assert.Single(shown)
+            Assert.DoesNotContain(MelriZaCommonModule.FormStates, Function(f) f.Loaded)
+        Finally
+            closer.Dispose()
+            AppContext.AppContext.RunningFromExe = False
+        End Try
+    End Sub
+
     ' The open pages closed as the program closes them, their changes dropped, and the program's page list emptied.
     Private Shared Sub ClosePages()
         For i As Integer = 0 To UBound(MelriZaCommonModule.FormStates)

@@ -105,7 +105,7 @@ Module WorkspaceModule
         If (Right$(sFileUSR, 1) = "\") Then
             sFileUSR = Left$(sFileUSR, Len(sFileUSR) - 1)
         End If
-        Dim xUserControlTabContainer As UserControlTabContainer = MelriZaCommonModule.FixedPageContainer
+        Dim xUserControlTabContainer As UserControlTabContainer = MelriZaCommonModule.FixedScreensContainer
         Dim ds As New DataSet
         ds.DataSetName = "Display_WorkSpace"
         '--------------------------------------------------------------------------------------------------------------------
@@ -602,7 +602,7 @@ Module WorkspaceModule
         End If
 
         Dim xFrmMDI As frmMDI = frmMDI
-        Dim xUserControlTabContainer As UserControlTabContainer = MelriZaCommonModule.FixedPageContainer
+        Dim xUserControlTabContainer As UserControlTabContainer = MelriZaCommonModule.FixedScreensContainer
         'apro il workspace
         '-------------------------
 

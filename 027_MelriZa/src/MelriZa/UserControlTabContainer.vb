@@ -23,7 +23,7 @@ Public Class UserControlTabContainer
 
     Public Sub CreateNBars(ByVal count As Integer)
         For i As Integer = 1 To count
-            Dim newBar As New Bar With {.Name = "Bar" & _barManager.Bars.Count, .Dock = DockStyle.Left, .Width = Math.Max(1, DockSite9.Width \ Math.Max(1, count))}
+            Dim newBar As New Bar With {.Name = "Bar" & (_barManager.Bars.Count + 1), .Dock = DockStyle.Left, .Width = Math.Max(1, DockSite9.Width \ Math.Max(1, count))}
             _barManager.Bars.Add(newBar)
             DockSite9.Controls.Add(newBar)
             newBar.BringToFront()
@@ -51,14 +51,14 @@ Public Class UserControlTabContainer
         Return _barManager.Bars.Where(Function(b) b.Items.Count > 0).Count()
     End Function
 
-    ''' <summary>Names the bars that hold windows Bar0, Bar1… in their order, dropping the empty ones.</summary>
+    ''' <summary>Names the bars that hold windows Bar1, Bar2… in their order (the workspace finds a window's bar by its index + 1), dropping the empty ones.</summary>
     Public Sub RenameBars()
         For Each emptyBar As Bar In _barManager.Bars.Where(Function(b) b.Items.Count = 0).ToList()
             DockSite9.Controls.Remove(emptyBar)
             _barManager.Bars.Remove(emptyBar)
         Next
         For i As Integer = 0 To _barManager.Bars.Count - 1
-            _barManager.Bars(i).Name = "Bar" & i
+            _barManager.Bars(i).Name = "Bar" & (i + 1)
         Next
         FillLastBar()
     End Sub
@@ -78,9 +78,10 @@ Public Class UserControlTabContainer
         Return _barManager.Bars.FirstOrDefault(Function(b) item IsNot Nothing AndAlso b.Items.Contains(item))
     End Function
 
-    Public Function GetBarIndexFromWindowIndex(ByVal windowIndex As Integer) As String
+    ''' <summary>The index of the bar holding the window, as the workspace stores it (from 0); -1 when none.</summary>
+    Public Function GetBarIndexFromWindowIndex(ByVal windowIndex As Integer) As Integer
         Dim dockBar As Bar = GetBarFromWindowIndex(windowIndex)
-        Return If(dockBar Is Nothing, "", dockBar.Name)
+        Return If(dockBar Is Nothing, -1, _barManager.Bars.IndexOf(dockBar))
     End Function
 
     Public Sub CustomSaveLayout(ByVal fileName As String)

@@ -36,10 +36,10 @@ Partial Friend Class DisplayController
         Shown = True
     End Sub
 
-    ''' <summary>The page's database file, as the workspace keeps it.</summary>
+    ''' <summary>The page's folder and name (no extension): the workspace keeps the name, its last part.</summary>
     Public Function GetFormPath() As String
         With MelriZaCommonModule.FormStates(FormIndex)
-            Return Trim(.Databasepath) & "\" & Trim(.DatabaseName) & Trim(.DatabaseExtension)
+            Return Trim(.Databasepath) & "\" & Trim(.DatabaseName)
         End With
     End Function
 
