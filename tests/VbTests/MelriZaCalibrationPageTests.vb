@@ -95,6 +95,7 @@ Public Class MelriZaCalibrationPageTests
         ClosePages()
         Dim opened As Integer = MelriZa.ActiveWindowProvider.OpenPageFile(saved)
         Assert.True(opened >= 0)
+        Assert.Single(MelriZaCommonModule.FormStates.Where(Function(f) f.Loaded))
         Assert.Equal(MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_CALIBRAZIONE, MelriZaCommonModule.FormStates(opened).Sottomodalita_comunicazione)
         Dim back As TalvaLor.CtrlWinClass = Assert.Single(MelriZaCommonModule.ControlCache(opened).Values)
         Assert.Equal({105L, 2L}, {CLng(back.tipo), back.VarAddressAndSize.VarSource.CalibrationOffset})
