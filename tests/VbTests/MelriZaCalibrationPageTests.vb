@@ -107,6 +107,15 @@ Public Class MelriZaCalibrationPageTests
             If editor.Stability = CalneZa.ECTConst.ArrayStabilitylevels.RUNNING Then Exit For
         Next
         Assert.Equal({"1", "2", "3", "4", "5", "6"}, editor.Grid_New.Rows.Cast(Of DataGridViewRow).SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell).Select(Function(c) CStr(c.Value))).ToArray())
+
+        ' The window exported to the main menu's workspace and handed back at the next start.
+        Directory.CreateDirectory(CalneZa.EvneZa.GetWorkspaceDirectory(""))
+        DisplayWorkspace.WorkspaceModule.IsExportPending = True
+        Dim exported As String = DisplayWorkspace.WorkspaceModule.BuildExportWorkspace()
+        ClosePages()
+        File.Copy(exported, DisplayWorkspace.WorkspaceModule.GetImportFilePath(), True)
+        DisplayWorkspace.WorkspaceModule.ImportWorkspace()
+        Assert.Equal("CAL", Assert.Single(MelriZaCommonModule.FormStates.Where(Function(f) f.Loaded)).DatabaseName)
     End Sub
     <Fact>
     Public Sub WorkspaceWrittenAtTheCloseOpensItsPagesAgainAndReportsAMissingOne()

@@ -1169,6 +1169,8 @@ Module WorkspaceModule
                 End If
                 If ds.Tables.Contains("DisplayCalibrationContents") Then
                     If ds.Tables("DisplayCalibrationContents").Rows.Count > 0 Then
+                        ' The hidden tab, where a calibration window of no page was (as for the floating windows).
+                        MainWindowModule.EnsureHiddenTab()
                         With ds.Tables("DisplayCalibrationContents")
                             If .Columns.Contains("PageName") Then
                                 .Columns.Add("PageIndex", GetType(Integer))

@@ -21,10 +21,10 @@ Module ActiveWindowProvider
         Public Message As String = ""
     End Class
 
-    ''' <summary>The key of the page shown (the name of the selected tab); "" with none.</summary>
+    ''' <summary>The key of the page shown (the name of the selected tab); "" with none (the hidden tab of the windows of no page is never shown as a page).</summary>
     Public Function GetActivePageKey() As String
         Dim tab As DevComponents.DotNetBar.BaseItem = If(MainWindow.MainWindowModule.MainTabStrip Is Nothing, Nothing, MainWindow.MainWindowModule.MainTabStrip.SelectedTab)
-        Return If(tab Is Nothing, "", tab.Name)
+        Return If(tab Is Nothing OrElse tab.Name = MainWindow.MainWindowModule.GetHiddenTabName(), "", tab.Name)
     End Function
     ''' <summary>A tool window open over the pages (closed before another page is opened); Nothing with none.</summary>
     Public ActiveWindow As Form
