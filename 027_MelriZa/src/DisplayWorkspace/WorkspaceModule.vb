@@ -105,7 +105,7 @@ Module WorkspaceModule
         If (Right$(sFileUSR, 1) = "\") Then
             sFileUSR = Left$(sFileUSR, Len(sFileUSR) - 1)
         End If
-        Dim xUserControlTabContainer As UserControlTabContainer = MelriZaCommonModule.FixedPageContainer
+        Dim xUserControlTabContainer As UserControlTabContainer = MelriZaCommonModule.FixedScreensContainer
         Dim ds As New DataSet
         ds.DataSetName = "Display_WorkSpace"
         '--------------------------------------------------------------------------------------------------------------------
@@ -602,7 +602,7 @@ Module WorkspaceModule
         End If
 
         Dim xFrmMDI As frmMDI = frmMDI
-        Dim xUserControlTabContainer As UserControlTabContainer = MelriZaCommonModule.FixedPageContainer
+        Dim xUserControlTabContainer As UserControlTabContainer = MelriZaCommonModule.FixedScreensContainer
         'apro il workspace
         '-------------------------
 
@@ -1169,6 +1169,8 @@ Module WorkspaceModule
                 End If
                 If ds.Tables.Contains("DisplayCalibrationContents") Then
                     If ds.Tables("DisplayCalibrationContents").Rows.Count > 0 Then
+                        ' The hidden tab, where a calibration window of no page was (as for the floating windows).
+                        MainWindowModule.EnsureHiddenTab()
                         With ds.Tables("DisplayCalibrationContents")
                             If .Columns.Contains("PageName") Then
                                 .Columns.Add("PageIndex", GetType(Integer))

@@ -21,10 +21,10 @@ Module ActiveWindowProvider
         Public Message As String = ""
     End Class
 
-    ''' <summary>The key of the page shown (the name of the selected tab); "" with none.</summary>
+    ''' <summary>The key of the page shown (the name of the selected tab); "" with none (the hidden tab of the windows of no page is never shown as a page).</summary>
     Public Function GetActivePageKey() As String
         Dim tab As DevComponents.DotNetBar.BaseItem = If(MainWindow.MainWindowModule.MainTabStrip Is Nothing, Nothing, MainWindow.MainWindowModule.MainTabStrip.SelectedTab)
-        Return If(tab Is Nothing, "", tab.Name)
+        Return If(tab Is Nothing OrElse tab.Name = MainWindow.MainWindowModule.GetHiddenTabName(), "", tab.Name)
     End Function
     ''' <summary>A tool window open over the pages (closed before another page is opened); Nothing with none.</summary>
     Public ActiveWindow As Form
@@ -171,9 +171,17 @@ Module ActiveWindowProvider
             Dim file As String = dialog.FileName
             Dim current As String = IO.Directory.GetCurrentDirectory() & IO.Path.DirectorySeparatorChar
             If file.StartsWith(current) Then file = "." & IO.Path.DirectorySeparatorChar & file.Substring(current.Length)
-            App.DeviceStatus.CalibrationTools.OpenDeviceWindow(file, True, DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, PageOfNewWindow())
+            OpenPageFile(file)
         End Using
     End Sub
+
+    ''' <summary>Opens a page file on the page shown: a calibration page (in its NAME.CWD folder, as save-as and the workspace keep it) as a calibration window, any other as a display page; the window's index, -1 when none.</summary>
+    Public Function OpenPageFile(ByVal file As String) As Integer
+        If IO.Path.GetExtension(IO.Path.GetDirectoryName(file)).ToUpper() = ".CWD" Then
+            Return App.DeviceStatus.CalibrationTools.OpenDatabaseWindow(file, True, DisplayFormStateClass.CONTAINER_TYPE.CALIBRATIONITEMS, PageOfNewWindow())
+        End If
+        Return App.DeviceStatus.CalibrationTools.OpenDeviceWindow(file, True, DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, PageOfNewWindow())
+    End Function
 
     ''' <summary>0 when the ECU answers again after being off line (the line is on), 1 otherwise.</summary>
     Public Function RecoverFromCentralUnitOffline() As Integer
