@@ -26,13 +26,18 @@ Public Class MelriZaMainWindow
         AppContext.AppContext.GridFilterService = New TalvaLor.CalibrationModifier(Nothing, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), MelriZa.StartupModule.ApplicationID)
         AppContext.AppContext.Devices = TalvaLor.EvneZa.GetIps(False)
         MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
-        Dim main As New MelriZa.frmMDI()
+        ' The program's own main window, My.Forms.frmMDI, which the modules also name by its class.
+        Dim forms As Object = GetType(MelriZa.frmMDI).Assembly.GetType("My.MyProject").GetProperty("Forms", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing)
+        Dim main As MelriZa.frmMDI = CType(forms.GetType().GetProperty("frmMDI").GetValue(forms), MelriZa.frmMDI)
         main.Show()
         Application.DoEvents()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         AppContext.AppContext.MainForm.Dispose()
+        ' The program's message window lasts as long as its process: gone with the main window here, so later tests' comm agent sees no tool window.
+        Dim messaging As Reflection.FieldInfo = GetType(MelriZa.frmMDI).Assembly.GetType("MainWindow.MainWindowModule").GetField("_windowMessaging", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
+        CType(messaging.GetValue(Nothing), NativeWindow)?.DestroyHandle()
         Environment.CurrentDirectory = oldDir
         If oldPath IsNot Nothing Then CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", oldPath)
         Directory.Delete(DataDir, True)
