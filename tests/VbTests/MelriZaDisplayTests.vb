@@ -35,9 +35,10 @@ Public Class MelriZaMainWindow
 
     Public Sub Dispose() Implements IDisposable.Dispose
         AppContext.AppContext.MainForm.Dispose()
-        ' The program's message window lasts as long as its process: gone with the main window here, so later tests' comm agent sees no tool window.
-        Dim messaging As Reflection.FieldInfo = GetType(MelriZa.frmMDI).Assembly.GetType("MainWindow.MainWindowModule").GetField("_windowMessaging", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
-        CType(messaging.GetValue(Nothing), NativeWindow)?.DestroyHandle()
+        ' The program's message window lasts as long as its process, and Mono's NativeWindow.DestroyHandle throws on it:
+        ' its title is cleared, so that a later test's comm agent finds no display tool window open.
+        Dim messaging As NativeWindow = CType(GetType(MelriZa.frmMDI).Assembly.GetType("MainWindow.MainWindowModule").GetField("_windowMessaging", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing), NativeWindow)
+        If messaging IsNot Nothing Then GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethod("Text", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic, Nothing, {GetType(IntPtr), GetType(String)}, Nothing).Invoke(Nothing, New Object() {messaging.Handle, ""})
         Environment.CurrentDirectory = oldDir
         If oldPath IsNot Nothing Then CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", oldPath)
         Directory.Delete(DataDir, True)
