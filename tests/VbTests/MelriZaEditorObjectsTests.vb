@@ -257,6 +257,9 @@ Public Class MelriZaEditorObjectsTests
         ' The newest point is at a later time, at the channel's value.
         Assert.True(CDbl(line.XValues(line.XValues.Count - 1)) > lastTime)
         Assert.Equal(42.0, CDbl(line.Values(line.Values.Count - 1)))
+        ' The same item takes the page back to its controls (then it is closed).
+        page.HandlePopupCommand("WINEDITOR_POPUP_SEND_TO_CHART")
+        Assert.Equal(MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY, MelriZaCommonModule.FormStates(measure.windowindex).Sottomodalita_comunicazione)
     End Sub
 
     Private Shared Function Grid(ByVal properties As MelriZa.frmProperties, ByVal name As String) As DataGridView

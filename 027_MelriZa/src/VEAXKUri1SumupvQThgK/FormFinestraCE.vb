@@ -424,6 +424,8 @@ Partial Friend Class DisplayController
         Else
 
             ClearWindow(False)  ' vedi sopra: permette al timer qscan della main windows di processare l'evento.
+            ' The closed page's panel handles no more paints or clicks (its strip chart is gone).
+            DetachHandlers()
             ' gestione grafici
             FormStates(FormIndex).Current_X_Position = 0
             FormStates(FormIndex).Current_Y_Position = 0
