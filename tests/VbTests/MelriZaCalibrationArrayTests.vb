@@ -20,12 +20,7 @@ Public Class MelriZaCalibrationArrayTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         ApplicationRuntime.PollingModule.StopCommunication()
-        For i As Integer = 0 To UBound(MelriZaCommonModule.FormStates)
-            If MelriZaCommonModule.FormStates(i).Loaded AndAlso MelriZaCommonModule.ItemControllers(i) IsNot Nothing Then
-                MelriZaCommonModule.ItemControllers(i).Modified = False
-                MelriZaCommonModule.ItemControllers(i).OnFormClosing(Nothing, New FormClosingEventArgs(CloseReason.UserClosing, False))
-            End If
-        Next
+        MelriZaDisplayTests.ClosePages()
         Environment.CurrentDirectory = Path.GetDirectoryName(folder)
     End Sub
 

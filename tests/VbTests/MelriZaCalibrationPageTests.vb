@@ -20,12 +20,7 @@ Public Class MelriZaCalibrationPageTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         ApplicationRuntime.PollingModule.StopCommunication()
-        For i As Integer = 0 To UBound(MelriZaCommonModule.FormStates)
-            If MelriZaCommonModule.FormStates(i).Loaded AndAlso MelriZaCommonModule.ItemControllers(i) IsNot Nothing Then
-                MelriZaCommonModule.ItemControllers(i).Modified = False
-                MelriZaCommonModule.ItemControllers(i).OnFormClosing(Nothing, New FormClosingEventArgs(CloseReason.UserClosing, False))
-            End If
-        Next
+        MelriZaDisplayTests.ClosePages()
         Environment.CurrentDirectory = Path.GetDirectoryName(folder)
     End Sub
 
@@ -169,12 +164,7 @@ Public Class MelriZaCalibrationPageTests
 
     ' The open pages closed as the program closes them, their changes dropped, and the program's page list emptied.
     Private Shared Sub ClosePages()
-        For i As Integer = 0 To UBound(MelriZaCommonModule.FormStates)
-            If MelriZaCommonModule.FormStates(i).Loaded AndAlso MelriZaCommonModule.ItemControllers(i) IsNot Nothing Then
-                MelriZaCommonModule.ItemControllers(i).Modified = False
-                MelriZaCommonModule.ItemControllers(i).OnFormClosing(Nothing, New FormClosingEventArgs(CloseReason.UserClosing, False))
-            End If
-        Next
+        MelriZaDisplayTests.ClosePages()
         MelriZaCommonModule.ControlCache.Clear()
         MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
     End Sub

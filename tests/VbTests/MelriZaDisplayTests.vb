@@ -68,7 +68,7 @@ Public Class MelriZaDisplayTests
     End Sub
 
     ' The open pages closed as the program closes them, their changes dropped.
-    Private Shared Sub ClosePages()
+    Friend Shared Sub ClosePages()
         For i As Integer = 0 To UBound(MelriZaCommonModule.FormStates)
             If MelriZaCommonModule.FormStates(i).Loaded AndAlso MelriZaCommonModule.ItemControllers(i) IsNot Nothing Then
                 MelriZaCommonModule.ItemControllers(i).Modified = False

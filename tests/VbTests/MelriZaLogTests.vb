@@ -43,17 +43,14 @@ Public Class MelriZaLogTests
         AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, Nothing, AppContext.AppContext.AlterDeviceMode, "TEST", False, False, False)
         MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
         MelriZaCommonModule.ControlCache.Clear()
+        ' No log of another test's left running: the start below starts one.
+        MelriZa.LogService.CloseLog()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         MelriZa.LogService.CloseLog()
         ApplicationRuntime.PollingModule.StopCommunication()
-        For i As Integer = 0 To UBound(MelriZaCommonModule.FormStates)
-            If MelriZaCommonModule.FormStates(i).Loaded AndAlso MelriZaCommonModule.ItemControllers(i) IsNot Nothing Then
-                MelriZaCommonModule.ItemControllers(i).Modified = False
-                MelriZaCommonModule.ItemControllers(i).OnFormClosing(Nothing, New FormClosingEventArgs(CloseReason.UserClosing, False))
-            End If
-        Next
+        MelriZaDisplayTests.ClosePages()
         Environment.CurrentDirectory = Path.GetDirectoryName(folder)
     End Sub
 

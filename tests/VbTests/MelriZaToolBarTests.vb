@@ -23,12 +23,7 @@ Public Class MelriZaToolBarTests
     ' The line closed and the pages closed, their changes dropped, for the tests that follow.
     Public Sub Dispose() Implements IDisposable.Dispose
         ApplicationRuntime.PollingModule.StopCommunication()
-        For i As Integer = 0 To UBound(MelriZaCommonModule.FormStates)
-            If MelriZaCommonModule.FormStates(i).Loaded AndAlso MelriZaCommonModule.ItemControllers(i) IsNot Nothing Then
-                MelriZaCommonModule.ItemControllers(i).Modified = False
-                MelriZaCommonModule.ItemControllers(i).OnFormClosing(Nothing, New FormClosingEventArgs(CloseReason.UserClosing, False))
-            End If
-        Next
+        MelriZaDisplayTests.ClosePages()
         App.DeviceStatus.CalibrationTools.currentActivePageNO = -1
         Environment.CurrentDirectory = Path.GetDirectoryName(Environment.CurrentDirectory)
     End Sub
