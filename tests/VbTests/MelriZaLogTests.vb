@@ -9,12 +9,16 @@ Friend Module MelriZaLogSettingsWindow
         Return CType(window.Controls.Find(name, True)(0), T)
     End Function
 
-    ' Starts a timer that acts on the window once it shows (the start waits for it, modal).
+    ' Starts a timer that acts on the window once it has shown for a tick (its Load done; the start waits for it, modal).
     Friend Sub Answer(ByVal act As Action(Of Form))
         Dim timer As New Timer With {.Interval = 50}
+        Dim seen As Form = Nothing
         AddHandler timer.Tick, Sub()
-                                   Dim window As Form = Application.OpenForms.OfType(Of MelriZa.frmLog)().FirstOrDefault()
-                                   If window Is Nothing OrElse Not window.Visible Then Return
+                                   Dim window As Form = Application.OpenForms.OfType(Of MelriZa.frmLog)().FirstOrDefault(Function(f) f.Visible)
+                                   If window Is Nothing OrElse window IsNot seen Then
+                                       seen = window
+                                       Return
+                                   End If
                                    timer.Dispose()
                                    act(window)
                                End Sub
