@@ -400,19 +400,23 @@ Friend Module DeviceFileOperations
                 DeviceBaseFullNAMEinBaseform = SharedVars.ECTDevicesXMLClassObj.GetDevice_MainDevice_BaseFormFullPath_FromUnknown(DeviceBaseNaME)
 
                 Dim mydirname As String = IO.Path.GetDirectoryName(DeviceBaseFullNAMEinBaseform)
+                ' The ELF name as the device list keeps it (upper case); its file is ELF\<name>.ELF in the
+                ' devices' folder (the one holding the device's folder), where the validation reads it.
+                Dim elfName As String = UCase(IO.Path.GetFileNameWithoutExtension(CommandLineOptions.ValidateSecondFileName))
 
-                Dim destElfFile_FullPath As String = IO.Path.Combine(mydirname, "ELF", IO.Path.GetFileName(CommandLineOptions.ValidateSecondFileName))
-                ' The paths are compared ignoring case so an ELF file already in the device's ELF
+                Dim destElfFile_FullPath As String = IO.Path.Combine(IO.Path.GetDirectoryName(mydirname), "ELF", elfName & ".ELF")
+                ' The paths are compared ignoring case so an ELF file already in the devices' ELF
                 ' folder is not copied onto itself. Copy errors are ignored.
                 If CommandLineOptions.ValidateSecondFileName.ToUpper <> destElfFile_FullPath.ToUpper Then
                     Try
+                        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(destElfFile_FullPath))
                         IO.File.Copy(CommandLineOptions.ValidateSecondFileName, destElfFile_FullPath, True)
                     Catch ex As Exception
                     End Try
                 End If
 
                 'Se il source code non esiste
-                Dim destSrcFile_FullPath As String = IO.Path.Combine(mydirname, DeviceBaseNaME & "." & IO.Path.GetFileNameWithoutExtension(CommandLineOptions.ValidateSecondFileName)) & ".XML"
+                Dim destSrcFile_FullPath As String = IO.Path.Combine(mydirname, DeviceBaseNaME & "." & elfName) & ".XML"
                 ' The source XML is named base name, dot, ELF file name. It is created only when
                 ' missing, and an existing one is reused as is.
                 If Not IO.File.Exists(destSrcFile_FullPath) Then
@@ -426,8 +430,6 @@ Friend Module DeviceFileOperations
                         IO.File.Copy(CommandLineOptions.ValidateFileName, tmpfile, True)
                     Catch ex As Exception
                     End Try
-                    Dim multidevicemodel As Integer
-                    multidevicemodel = SharedVars.ECTDevicesXMLClassObj.GetDevice_MainIndex(CommandLineOptions.ValidateFileName)
                     Dim DS As New DataSet
                     Dim vistobasedevice As Boolean
                     Dim modified As Boolean
@@ -437,8 +439,10 @@ Friend Module DeviceFileOperations
                     Dim comment As String = ""
                     SharedVars.ECTDevicesXMLClassObj.MyRead_DEVICE_MACRO(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, SharedVars.MyAlterParameter, DS, SharedVars.ECTDevicesXMLClassObj.CleanMultiDeviceSuffix(CommandLineOptions.ValidateFileName), vistobasedevice, databaseissequred, integrityrestored, comment, False, modified, devencrypted, False, True)
                     ' Only row 0 of ELFData is updated.
-                    DS.Tables("ELFData").Rows(0).Item("ELFName") = Path.GetFileNameWithoutExtension(CommandLineOptions.ValidateSecondFileName)
-                    SharedVars.ECTDevicesXMLClassObj.MyWrite_DEVICE_MACRO(SharedVars.MyRemotableDatabaseManagementInterfaceObj, SharedVars.MyRemotable32AgentInterfaceObj, DS, multidevicemodel, False, False, "", vistobasedevice, modified, devencrypted)
+                    DS.Tables("ELFData").Rows(0).Item("ELFName") = elfName
+                    ' Written in place (modified holds the encryption flag read): through the list an ELF
+                    ' device's index names its main source file, whose base form X.XML the write deletes.
+                    SharedVars.ECTDevicesXMLClassObj.MyWrite_DEVICE_MACRO_DIRECT(SharedVars.MyRemotableDatabaseManagementInterfaceObj, DS, CalneZa.ProcessAndWindowModule.LocalProgramPath(CommandLineOptions.ValidateFileName), modified, vistobasedevice, "", False, "", False, False)
                     DS.Dispose()
                     IO.File.Copy(CommandLineOptions.ValidateFileName, destSrcFile_FullPath, True)
                     IO.File.Copy(tmpfile, CommandLineOptions.ValidateFileName, True)

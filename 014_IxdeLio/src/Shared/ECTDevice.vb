@@ -16,6 +16,7 @@ Namespace DorroLio
         Public Loaded As Boolean
         Public Description As String = ""
         Public ElfName As String = ""
+        Private _encrypted As Boolean
 
         ''' <summary>Reads device deviceIndex of the list; Loaded tells whether the read succeeded.</summary>
         Public Sub New(ByVal sharedVars As IxdeLioSharedVariablesClass, ByVal loadInBackground As Boolean, ByVal deviceIndex As Integer)
@@ -24,10 +25,10 @@ Namespace DorroLio
             Dim list As EvmeLor = sharedVars.ECTDevicesXMLClassObj
             If deviceIndex < 0 OrElse deviceIndex >= list.deviceListDataSet.Tables("Devices").Rows.Count Then Return
             DeviceFileName = list.CleanMultiDeviceSuffix(list.GetDevice_PathAndCompleteName(deviceIndex))
-            Dim isLocked, checksumExists, checksumResult, encrypted, protectedWithPassword As Boolean
+            Dim isLocked, checksumExists, checksumResult, protectedWithPassword As Boolean
             Dim message As String = ""
             DeviceDataSet = New DataSet
-            Loaded = list.MyRead_DEVICE_MACRO(sharedVars.MyRemotableDatabaseManagementInterfaceObj, sharedVars.MyRemotable32AgentInterfaceObj, sharedVars.MyAlterParameter, DeviceDataSet, DeviceFileName, isLocked, checksumExists, checksumResult, message, False, encrypted, protectedWithPassword, False, False) AndAlso DeviceDataSet IsNot Nothing
+            Loaded = list.MyRead_DEVICE_MACRO(sharedVars.MyRemotableDatabaseManagementInterfaceObj, sharedVars.MyRemotable32AgentInterfaceObj, sharedVars.MyAlterParameter, DeviceDataSet, DeviceFileName, isLocked, checksumExists, checksumResult, message, False, _encrypted, protectedWithPassword, False, False) AndAlso DeviceDataSet IsNot Nothing
         End Sub
 
         ''' <summary>The description (TabCan) and the ELF name (ELFData) of the device read.</summary>
@@ -57,10 +58,13 @@ Namespace DorroLio
             Return messages.Count = 0
         End Function
 
-        ''' <summary>Writes DeviceDataSet back to the device's file.</summary>
+        ''' <summary>
+        ''' Writes DeviceDataSet back to the file it was read from (an encrypted one is not written): an
+        ''' ELF device's source X.ELF.XML is written and the device's X.XML left in place.
+        ''' </summary>
         Public Function SimpleDeviceDatabaseSave(ByVal showMessages As Boolean, ByVal translationsAreCollapsed As Boolean) As Boolean
-            Dim versionUpdated, encrypted, protectedWithPassword As Boolean
-            Return _sharedVars.ECTDevicesXMLClassObj.MyWrite_DEVICE_MACRO(_sharedVars.MyRemotableDatabaseManagementInterfaceObj, _sharedVars.MyRemotable32AgentInterfaceObj, DeviceDataSet, DeviceIndex, False, False, "", versionUpdated, encrypted, protectedWithPassword)
+            Dim isLocked As Boolean
+            Return _sharedVars.ECTDevicesXMLClassObj.MyWrite_DEVICE_MACRO_DIRECT(_sharedVars.MyRemotableDatabaseManagementInterfaceObj, DeviceDataSet, DeviceFileName, _encrypted, isLocked, "", False, "", False, False)
         End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose
