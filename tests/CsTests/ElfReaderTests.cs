@@ -42,10 +42,11 @@ void _start(void) { for (;;) counter++; }
             return ((ELFSharp.ELF.Sections.SymbolTable<uint>)elf.GetSection(".symtab")).Entries.Where(e => e.Name != "").ToDictionary(e => e.Name, e => e.Value);
     }
 
-    static Dictionary<string, Dwarf_analyzer.ElfObjectType> Analyze(List<string> excludedPrefixes, List<Dwarf_analyzer.AddressRange> ranges, out long idAddress, out string idValue)
+    static Dictionary<string, Dwarf_analyzer.ElfObjectType> Analyze(List<string> excludedPrefixes, List<Dwarf_analyzer.AddressRange> ranges, out long idAddress, out string idValue, string elfFile = null)
     {
-        Assert.Equal(Consts.DWARF_ANALYSIS_RESULTCODE.Success, ELFReader.Load2(Elf.Value, out IELF elf));
-        var analyzer = new Dwarf_analyzer(Elf.Value, elf, excludedPrefixes, ranges.Count > 0, ranges);
+        elfFile = elfFile ?? Elf.Value;
+        Assert.Equal(Consts.DWARF_ANALYSIS_RESULTCODE.Success, ELFReader.Load2(elfFile, out IELF elf));
+        var analyzer = new Dwarf_analyzer(elfFile, elf, excludedPrefixes, ranges.Count > 0, ranges);
         var items = new Dwarf_analyzer.ElfObjectType_ECT[0];
         idAddress = 0;
         idValue = "";
@@ -75,6 +76,21 @@ void _start(void) { for (;;) counter++; }
         var counterAndCal = new Dwarf_analyzer.AddressRange { startAddress = symbols["counter"], endAddress = symbols["cal"] + 11 };
         var vars = Analyze(new List<string> { "cal" }, new List<Dwarf_analyzer.AddressRange> { counterAndCal }, out _, out _);
         Assert.Equal(new[] { "counter" }, vars.Keys);
+    }
+
+    // A 64-bit ELF built as a user builds one: 8-byte addresses beside the 32-bit DWARF format's 4-byte
+    // offsets (the unit's line table offset read as 8 bytes hid the variables after it).
+    [Fact]
+    public void AnalyzeListsTheScalarGlobalsOfA64BitElf()
+    {
+        string dir = Path.GetDirectoryName(Elf.Value);
+        File.WriteAllText(Path.Combine(dir, "small.c"), "int counter=3; unsigned short speed=100; int table[4]={1,2}; int main(void){return counter+speed+table[1];}");
+        var gcc = Process.Start(new ProcessStartInfo("gcc", "-g -gdwarf-4 -no-pie -o small.elf small.c") { WorkingDirectory = dir, UseShellExecute = false });
+        gcc.WaitForExit();
+        Assert.Equal(0, gcc.ExitCode);
+        var vars = Analyze(new List<string>(), new List<Dwarf_analyzer.AddressRange>(), out _, out _, Path.Combine(dir, "small.elf"));
+        Assert.Equal(new[] { "counter", "speed", "table[0]", "table[1]", "table[2]", "table[3]" }, vars.Keys);
+        Assert.Equal((vars["counter"].Address + 4, 2u), (vars["speed"].Address, vars["speed"].byteSize));
     }
 
     [Fact]

@@ -56,6 +56,33 @@ Public Class IxdeLioElfCheckTests
     End Sub
 
     <Fact>
+    Public Sub ValidateWithAnElfCopiesItIntoTheElfFolderAndKeepsTheDevice()
+        ' A plain device whose channels stand at the scalars' addresses of a 64-bit ELF built by gcc.
+        File.WriteAllText(Path.Combine(data.DataDir, "fw.c"), "int counter=3; unsigned short speed=100; int table[4]={1,2}; int main(void){return counter+speed+table[1];}")
+        Process.Start(New ProcessStartInfo("gcc", "-g -gdwarf-4 -no-pie -o fw.elf fw.c") With {.WorkingDirectory = data.DataDir, .UseShellExecute = False}).WaitForExit()
+        Dim nm As Process = Process.Start(New ProcessStartInfo("nm", "fw.elf") With {.WorkingDirectory = data.DataDir, .UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim symbols As String()() = nm.StandardOutput.ReadToEnd().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(l) l.Split(" "c)).ToArray()
+        Assert.Equal(0, data.Run("/CREATE FUEL 4"))
+        Dim device As New DataSet
+        device.ReadXml(data.DeviceFile("FUEL"), XmlReadMode.ReadSchema)
+        For Each name As String In {"counter", "speed"}
+            device.Tables("Channels").Rows.Add(device.Tables("Channels").NewRow())
+            device.Tables("Channels").Rows(device.Tables("Channels").Rows.Count - 1)("FactoryName") = name
+            device.Tables("Channels").Rows(device.Tables("Channels").Rows.Count - 1)("Address") = "0x" & Hex(Convert.ToUInt32(symbols.Single(Function(f) f.Length = 3 AndAlso f(2) = name)(0), 16))
+        Next
+        device.WriteXml(data.DeviceFile("FUEL"), XmlWriteMode.WriteSchema)
+
+        ' The ELF goes into the devices' ELF folder, the source device FUEL.FW.XML names it and passes, FUEL.XML stays.
+        Assert.Equal(0, data.Run("/VALIDATE DEVICE/FUEL.DEV/FUEL.XML fw.elf"))
+        Assert.True(File.Exists(Path.Combine(data.DataDir, "DEVICE", "ELF", "FW.ELF")))
+        Assert.True(File.Exists(data.DeviceFile("FUEL")))
+        Dim source As New DataSet
+        source.ReadXml(Path.Combine(data.DataDir, "DEVICE", "FUEL.DEV", "FUEL.FW.XML"), XmlReadMode.ReadSchema)
+        Assert.Equal("FW", source.Tables("ELFData").Rows(0)("ELFName"))
+        Assert.True(CBool(source.Tables("ValidationResult").Rows(0)("OverallValidationResult")))
+    End Sub
+
+    <Fact>
     Public Sub TheEditorsElfValidationReadsTheElfAndSetsAChannelToItsElfAddress()
         Dim counter As UInteger = ElfDevice("SPARK", "SPARKFW", 3)
         ' The window's load validates the device against its ELF (message 64 answered).

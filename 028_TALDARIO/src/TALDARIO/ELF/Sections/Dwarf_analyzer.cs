@@ -1159,15 +1159,9 @@ public class Dwarf_analyzer
                 return ReadAddressStatic(file, block4_temp_value);
 
             case DW_FORM_sec_offset:
-                switch (address_size)
-                {
-                    case 4:
-                        EndianessAwareAssignement_UInt32(file);
-                        break;
-                    case 8:
-                        EndianessAwareAssignement_UInt64(file);
-                        break;
-                }
+                // An offset of the 32-bit DWARF format (the units' lengths are read as such): 4 bytes
+                // whatever the address size
+                EndianessAwareAssignement_UInt32(file);
                 return_address.isValid = false;
                 return return_address;
 
@@ -1491,6 +1485,7 @@ public class Dwarf_analyzer
                 case DW_FORM_data4:
                 case DW_FORM_ref4:
                 case DW_FORM_strp:
+                case DW_FORM_sec_offset:
                     file.Position += 4;
                     break;
                 case DW_FORM_data8:
@@ -1514,17 +1509,6 @@ public class Dwarf_analyzer
                     break;
                 case DW_FORM_string:
                     GetStringValue(file, 0);
-                    break;
-                case DW_FORM_sec_offset:
-                    switch (address_size)
-                    {
-                        case 4:
-                            file.Position += 4;
-                            break;
-                        case 8:
-                            file.Position += 8;
-                            break;
-                    }
                     break;
                 case DW_FORM_exprloc:
                     {
