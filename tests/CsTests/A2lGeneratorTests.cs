@@ -48,6 +48,23 @@ public class A2lGeneratorTests
     }
 
     [Fact]
+    public void ChannelWithoutScalingGetsTheIdentityConversionAndItsDataTypesLimits()
+    {
+        string device = MakeDevice("SPEED");
+        var ds = new DataSet();
+        ds.ReadXml(device, XmlReadMode.ReadSchema);
+        ds.Tables["Channels"].Rows[0]["Channel_ScalingID"] = "";
+        ds.WriteXml(device, XmlWriteMode.WriteSchema);
+        string a2l = Path.ChangeExtension(device, ".a2l");
+
+        Assert.Equal(0, new Lib_a2lgen_DN().A2lgenDoA2L(Path.Combine(Templates, "a2lgen.ini"), device, a2l, 1, 0));
+
+        string text = Flat(File.ReadAllText(a2l));
+        Assert.Contains("/begin COMPU_METHOD engine_speed.CONV \"Engine speed\" RAT_FUNC \"%3.1\" \"rpm\" COEFFS 0 -1.000000 0.000000 0 0.000000 -1.000000 /end COMPU_METHOD", text);
+        Assert.Contains("/begin MEASUREMENT engine_speed \"Engine speed\" UWORD engine_speed.CONV 0 0 0.000000 65535.000000 FORMAT", text);
+    }
+
+    [Fact]
     public void SharedAxisConvertsByItsBreakPointScalingNotItsCalibrationType()
     {
         string device = MakeDevice("SPEED");

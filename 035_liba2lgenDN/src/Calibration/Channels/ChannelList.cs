@@ -37,10 +37,14 @@ namespace Calibration.Channels
         // Reset for each row; it is set false when the Type column holds a value outside the known
         // categories.
         var chIstypeOK = true;
+        // The record's own coefficients (G1, O1, G2, O2) start as the identity that an unscaled channel
+        // is written with (G1 1, O1 0, G2 0, O2 1, as PrepareMeasurement sets them), for a row that has none.
         var tmp = new A2LGen.MapCurveRecord
         {
           GroupIds = new List<string>(),
-          IsExportable = true
+          IsExportable = true,
+          MinValue = 1,
+          MaxEditValue = 1
         };
         foreach (var column in dt.Columns.Cast<DataColumn>())
         {
