@@ -113,6 +113,11 @@ Public Class IxdeLioEditorSaveTests
                                    End Sub)
         CType(Member(scalings, "Scalings_Navigator_Aggiungi"), ToolStripItem).PerformClick()
 
+        ' The general page's description: its button (expert mode) asks it.
+        CType(Member(window, "ExpertMode"), ToolStripItem).PerformClick()
+        MainMenuStart.AnswerNextDialog("Injector driver")
+        CType(Member(window, "ModificaDes"), Button).PerformClick()
+
         ' Save writes the device through the device list; the editor then ends with 10 (the list reloads it).
         CType(Member(window, "salvaToolStripMenuItem"), ToolStripItem).PerformClick()
         Assert.Equal(10, CInt(Member("IxdeLio.DeviceModule", "EditorExitCode")))
@@ -126,6 +131,7 @@ Public Class IxdeLioEditorSaveTests
         Assert.Equal("RPM_SCALE", channel("Channel_ScalingID"))
         Dim scaling As DataRow = saved.Tables("CalibrationScalings").Select("ID = 'RPM_SCALE'").Single()
         Assert.Equal({"0.25", "0", "0", "1"}, {scaling("G1"), scaling("O1"), scaling("G2"), scaling("O2")})
+        Assert.Equal("Injector driver", saved.Tables("TabCan").Rows(0)("Descrizione"))
     End Sub
 
     <Fact>
