@@ -306,7 +306,7 @@ Partial Public Class Calibration
 
 
         ' Both data sets are owned by this instance and are disposed in Close.
-        Call CalneZa.EvneZa.CaricaFileMenu("DALMETRA", TextDataSet)
+        Call CalneZa.EvneZa.CaricaFileMenu("DalmeTra", TextDataSet)
         Call CalneZa.EvneZa.CaricaFileMenu("MelsaVik", DictionaryDataSet)
 
         Call Initialize()

@@ -33,6 +33,18 @@ Public Class DalmeTraFileTests
     End Sub
 
     <Fact>
+    Public Sub ADamagedTableShorterThanTheDescriptorIsReportedThroughTheCalibrationsTexts()
+        ' Not a text table, so 7 bytes: TalvaLor's Calibration reports them (message 38 of the
+        ' texts its constructor loaded) and fills the table up to the descriptor's 13 bytes.
+        DalmeTraDevice.UseCalibrationDevice()
+        File.WriteAllText("BAD.TAB", "12 xx 7")
+        Dim opened As Boolean
+        Assert.Equal({"The calibration table is shorter than the descriptor ( 7 < 13)"}, Opening("BAD.TAB", opened))
+        Assert.True(opened)
+        Assert.Equal(13, AppState.CalibrationGlobals.Calibrations(0).BasicCalibrationInfo.num_bytes_tabella)
+    End Sub
+
+    <Fact>
     Public Sub ATextTableReadsValuesSeparatedByLineFeedsAndTabs()
         DalmeTraDevice.UseCalibrationDevice()
         File.WriteAllText("MAP.TAB", "1" & vbTab & "2 3 4 5 6 7 8" & vbLf & "9 10 11 12 13 14 15 16" & vbLf)
