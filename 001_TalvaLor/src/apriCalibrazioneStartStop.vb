@@ -10,10 +10,10 @@ Public Class apriCalibrazioneStartStop
         Calibration = 1
         PaginaECU = 1
         ECUTable = 1
-        ''' <summary>A calibration file (map) opened off line.</summary>
-        Mappa = 2
-        Calibration_library = 2
-        UserCustomizedTable = 2
+        ''' <summary>A calibration file (map) opened off line (the kind its open sets, as a new window's).</summary>
+        Mappa = 0
+        Calibration_library = 0
+        UserCustomizedTable = 0
     End Enum
 
     Public Enum TipoCalibrazione As Integer

@@ -366,7 +366,7 @@ namespace DevComponents.DotNetBar
         public Color RadialMenuItemDisabledForeground { get; set; }
     }
 
-    /// <summary>Its sub items pop up as a context menu at MenuLocation while Expanded; Closed follows.</summary>
+    /// <summary>Its sub items pop up as a context menu at MenuLocation while Expanded; Closed follows, after a clicked item's Click (Mono closes the menu first).</summary>
     public class RadialMenuContainer : BaseItem
     {
         ContextMenuStrip strip;
@@ -386,7 +386,7 @@ namespace DevComponents.DotNetBar
                 strip = new ContextMenuStrip();
                 if (Font != null) strip.Font = Font;
                 SubItemsCollection.Fill(strip.Items, SubItems);
-                strip.Closed += (s, e) => { var st = strip; strip = null; st.BeginInvoke((MethodInvoker)st.Dispose); Closed?.Invoke(this, EventArgs.Empty); };
+                strip.Closed += (s, e) => { var st = strip; strip = null; st.BeginInvoke((MethodInvoker)(() => { st.Dispose(); Closed?.Invoke(this, EventArgs.Empty); })); };
                 strip.Show(MenuLocation);
             }
         }

@@ -14,7 +14,6 @@ Public Module DalmeTraDevice
         For window As Integer = 0 To 1
             With AppState.CalibrationGlobals.Calibrations(window)
                 .Device_selezionato_fullPathDeviceName = .CalibECTDevicesXMLClassObj.GetDevice_PathAndCompleteName(0)
-                .BasicCalibrationInfo.TabelType = 0
                 .BasicCalibrationInfo.num_bytes_tabella = 0
                 .Requested_Calibration_Type_assignment = 1
                 .default_Calibration_Type = 1

@@ -198,10 +198,16 @@ Public Class DalmeTraGridTests
         DalmeTraDevice.UseCalibrationDevice()
         OpenMap(0)
         OpenMap(1, 8, 9, 10, 11, 20, 13)
-        ' The main window's timer pairs the loaded windows; the compare menu turns on the compare of raw values.
-        Calibration.Comparison.ComparisonHelpers.RefreshMenus(False)
+        ' Two calibrations opened from files are paired, and the main window offers their compare:
+        ' its menu's byte-by-byte entry turns it on.
         Assert.Equal(1, AppState.CalibrationGlobals.Calibrations(0).finestra_confronto)
-        Calibration.Comparison.ComparisonHelpers.CycleCompareMode(ComparisonModes.COMPARE_TS_BB)
+        Dim main As CalibrationEditorUi.MainForm = AppForms.AppRoot.MainForms.MainWindow
+        Assert.True(main.Compare2.Available)
+        main.Compare2.PerformClick()
+        Dim menu As DevComponents.DotNetBar.RadialMenuContainer = CType(GetType(CalibrationEditorUi.MainForm).GetField("radialContextMenu", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(main), DevComponents.DotNetBar.RadialMenuContainer)
+        CType(menu.SubItems.First(Function(item) CInt(item.Tag) = ComparisonModes.COMPARE_TS_BB), DevComponents.DotNetBar.ButtonItem).PerformClick()
+        menu.Expanded = False
+        Application.DoEvents()
         SelectMap(0)
         SelectMap(1)
         For Each index As Integer In {0, 1}

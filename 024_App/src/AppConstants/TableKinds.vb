@@ -1,5 +1,5 @@
 ' The codes the editor's modules compare with under their own names: the table kinds of
-' CalibrationInfoType.TabelType (1 an ECU calibration page, 2 a calibration file), the
+' CalibrationInfoType.TabelType (1 an ECU calibration page, 0 a calibration file), the
 ' calibration kinds, the compare modes, the limit objects and the descriptor object types.
 
 Public Enum enmTableType As Integer
@@ -12,9 +12,10 @@ Public Enum TableType As Integer
     RAMDATA_TABLE = 2
 End Enum
 
+''' <summary>The two table kinds a window is compared in: an ECU page and a calibration file.</summary>
 Public Enum TableTypes As Integer
     ANALOGICO = 1
-    SPECIALE = 2
+    SPECIALE = 0
 End Enum
 
 Public Enum TabelType As Integer
