@@ -55,6 +55,18 @@ Public Class DalmeTraFormatTests
     End Sub
 
     <Fact>
+    Public Sub TheReportShowsTheStoredChecksum()
+        DalmeTraDevice.UseCalibrationDevice(checksum:=True)
+        File.WriteAllText("MAP.TAB", "1 2 3 4 5 6 7 8 9 10 11 12 7 11 5 5" & vbCrLf)
+        DalmeTraDevice.Opened("MAP.TAB")
+        Dim failed As Boolean
+        ReportOutput.PrintModule.BuildPrintLines(0, failed)
+        ' The checksum as stored, 0x0505 (the words' XOR), after the values.
+        Assert.False(failed)
+        Assert.Matches("^CHK_+ +1285$", ReportOutput.PrintModule.PrintLines.Last())
+    End Sub
+
+    <Fact>
     Public Sub ThePrintFormOffersTheGroupOfTheMapSelected()
         DalmeTraDevice.UseCalibrationDevice()
         File.WriteAllText("MAP.TAB", "1 2 3 4 5 6 7 8 9 10 11 12 13 14 15 16" & vbCrLf)
