@@ -70,6 +70,17 @@ Public Class DalmeTraGridTests
     End Sub
 
     <Fact>
+    Public Sub AChangeNotAppliedIsAskedAboutWhenTheMapIsReadAgainAndPutBack()
+        DalmeTraDevice.UseCalibrationDevice()
+        OpenMap(0)
+        DalmeTraStart.Part(Of DataGridView)(window, "Grid_New").CurrentCell = DalmeTraStart.Part(Of DataGridView)(window, "Grid_New").Rows(1).Cells(1)
+        Click("BUTTON01")
+        ' The map read again (as a reload or a device refresh reads it) asks whether to apply the change; not applied, it is put back.
+        Assert.Equal({"The values were changed. Apply the changes?"}, DalmeTraDevice.Answered(Sub() App.Calibration.CalibrationGridHelper.EditCalibrationObject(AppForms.AppRoot.MainForms.MainWindow, 0, AppState.CalibrationGlobals.Calibrations(0).indice_oggetto)))
+        Assert.Equal(New Byte() {8, 9, 10, 11, 12, 13}, Values())
+    End Sub
+
+    <Fact>
     Public Sub OffsetAndGainTypedInTheToolBarOnTheSelectedCellsAndTheirUndo()
         DalmeTraDevice.UseCalibrationDevice()
         OpenMap(0)
