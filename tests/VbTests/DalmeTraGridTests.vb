@@ -70,6 +70,17 @@ Public Class DalmeTraGridTests
     End Sub
 
     <Fact>
+    Public Sub AChangeNotAppliedIsAskedAboutWhenTheMapIsReadAgainAndPutBack()
+        DalmeTraDevice.UseCalibrationDevice()
+        OpenMap(0)
+        DalmeTraStart.Part(Of DataGridView)(window, "Grid_New").CurrentCell = DalmeTraStart.Part(Of DataGridView)(window, "Grid_New").Rows(1).Cells(1)
+        Click("BUTTON01")
+        ' The map read again (as a reload or a device refresh reads it) asks whether to apply the change; not applied, it is put back.
+        Assert.Equal({"The values were changed. Apply the changes?"}, DalmeTraDevice.Answered(Sub() App.Calibration.CalibrationGridHelper.EditCalibrationObject(AppForms.AppRoot.MainForms.MainWindow, 0, AppState.CalibrationGlobals.Calibrations(0).indice_oggetto)))
+        Assert.Equal(New Byte() {8, 9, 10, 11, 12, 13}, Values())
+    End Sub
+
+    <Fact>
     Public Sub OffsetAndGainTypedInTheToolBarOnTheSelectedCellsAndTheirUndo()
         DalmeTraDevice.UseCalibrationDevice()
         OpenMap(0)
@@ -198,10 +209,16 @@ Public Class DalmeTraGridTests
         DalmeTraDevice.UseCalibrationDevice()
         OpenMap(0)
         OpenMap(1, 8, 9, 10, 11, 20, 13)
-        ' The main window's timer pairs the loaded windows; the compare menu turns on the compare of raw values.
-        Calibration.Comparison.ComparisonHelpers.RefreshMenus(False)
+        ' Two calibrations opened from files are paired, and the main window offers their compare:
+        ' its menu's byte-by-byte entry turns it on.
         Assert.Equal(1, AppState.CalibrationGlobals.Calibrations(0).finestra_confronto)
-        Calibration.Comparison.ComparisonHelpers.CycleCompareMode(ComparisonModes.COMPARE_TS_BB)
+        Dim main As CalibrationEditorUi.MainForm = AppForms.AppRoot.MainForms.MainWindow
+        Assert.True(main.Compare2.Available)
+        main.Compare2.PerformClick()
+        Dim menu As DevComponents.DotNetBar.RadialMenuContainer = CType(GetType(CalibrationEditorUi.MainForm).GetField("radialContextMenu", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(main), DevComponents.DotNetBar.RadialMenuContainer)
+        CType(menu.SubItems.First(Function(item) CInt(item.Tag) = ComparisonModes.COMPARE_TS_BB), DevComponents.DotNetBar.ButtonItem).PerformClick()
+        menu.Expanded = False
+        Application.DoEvents()
         SelectMap(0)
         SelectMap(1)
         For Each index As Integer In {0, 1}
