@@ -11,7 +11,9 @@ namespace ElneTix
     /// Writes a part as an MDF 3.30 file that MDFReader34 reads back: one data group whose records
     /// hold the common time (master channel) and one 8-byte float per channel (NaN where a sample
     /// has no value); the session header becomes the file comment and each band a trigger event
-    /// (its start as trigger time, its length as post-trigger time).
+    /// (its start as trigger time, its length as post-trigger time). The header's start counts from
+    /// 1970 (its time stamp is unsigned nanoseconds since then): a part with no start date, such as
+    /// an oscilloscope record (DateTime.MinValue), starts at 01:01:1970.
     /// </summary>
     public class MDFWriter
     {
@@ -24,7 +26,7 @@ namespace ElneTix
         public MDFWriter(string targetfile, string header, double duration, DateTime startTime, int utcTimeOffsetInMinutes, DataTable channelTable,
             MemoryBasedChannel[] timeChannels, MemoryBasedChannel[] yChannels, List<BandClass> bandList)
         {
-            fileName = targetfile; comment = header ?? ""; start = startTime; utcOffsetMinutes = utcTimeOffsetInMinutes;
+            fileName = targetfile; comment = header ?? ""; start = startTime < new DateTime(1970, 1, 1) ? new DateTime(1970, 1, 1) : startTime; utcOffsetMinutes = utcTimeOffsetInMinutes;
             channels = channelTable; bands = bandList;
         }
 
