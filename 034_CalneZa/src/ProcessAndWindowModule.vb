@@ -261,6 +261,9 @@ Public Module ProcessAndWindowModule
         ProcessExited = False
         FileName = LocalProgramPath(FileName)
         directoryname = System.IO.Path.GetDirectoryName(FileName)
+        ' A relative data folder (the registry's Path ".") is the caller's current folder: the
+        ' program started there reads the same one.
+        If Not System.IO.Path.IsPathRooted(Directory_Base_ECT()) Then directoryname = Environment.CurrentDirectory
         Dim p As System.Diagnostics.Process = New System.Diagnostics.Process()
         p.StartInfo.WorkingDirectory = directoryname
         p.StartInfo.FileName = FileName

@@ -137,6 +137,25 @@ Public Class CommonLibraryTests
         Assert.Null(GetKey32("HKEY_NOWHERE\Software", False))
     End Sub
 
+    <Fact>
+    Public Sub ProgramStartedWithARelativeDataFolderRunsInTheCallersFolder()
+        ' As the oscilloscope starts the charting tool from Bin: with the data folder ".", the program
+        ' must run where its caller does, or it reads another data folder (no texts, no devices).
+        Dim oldPath As Object = GetJalriRiaSettingRegistryValue("Path"), oldDir As String = Environment.CurrentDirectory
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "ect-exec-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Environment.CurrentDirectory = dir
+        SetJalriRiaSettingRegistryValue("Path", ".")
+        Try
+            Assert.Equal(0, ProcessAndWindowModule.ExecProcess("/bin/sh", "-c ""pwd > '" & dir & "/folder.txt'""", True))
+            Assert.Equal(dir, File.ReadAllText(Path.Combine(dir, "folder.txt")).Trim())
+        Finally
+            SetJalriRiaSettingRegistryValue("Path", If(oldPath, ""))
+            Environment.CurrentDirectory = oldDir
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
 End Class
 
 ' The suite's input box. It runs in the collection that runs alone: under Mono, fonts built on two
