@@ -2,8 +2,10 @@ using System;
 using System.Collections.Generic;
 using System.Data;
 using System.IO;
+using System.Reflection;
 using System.Windows.Forms;
 using CalneZa;
+using ElneTix;
 using EvteLio;
 using Microsoft.VisualBasic;
 using Xunit;
@@ -92,8 +94,9 @@ public class OscilloscopeTests : IDisposable
         for (int i = 0; i < controls.Length; i++)
         {
             string variable = "XA" + i;
-            // The trigger's reference value has the trigger channel's size, so it is written as is.
-            Channel(variable, 0x3100 + 4 * i, controls[i] == "XA_TriggerChannelReferenceValueAddress" ? 2 : 4, false);
+            // The trigger's reference value has the trigger channel's size, so it is written as is;
+            // the recorded samples lie at the data address, 0x3400.
+            Channel(variable, controls[i] == "XA_DataAddress" ? 0x3400 : 0x3100 + 4 * i, controls[i] == "XA_TriggerChannelReferenceValueAddress" ? 2 : 4, false);
             osc.Rows.Add(controls[i], variable);
         }
         osc.Rows.Add("MaximumChannelCount", "4");
@@ -141,6 +144,125 @@ public class OscilloscopeTests : IDisposable
         Assert.False(ProjectLibrary.ectserver.ReadMemoryArea(scope.DeviceFullName, scope.XA_DataAddress.name, (uint)samples.Length, ref samples));
         scope.SendResetCommand();
         Assert.Equal("2", Ecu(scope.XA_StartStopAddress.name));
+    }
+
+    static object Call(MainForm form, string method, params object[] args) =>
+        typeof(MainForm).GetMethod(method, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(form, args);
+
+    static T Field<T>(object owner, string name) =>
+        (T)owner.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(owner);
+
+    /// <summary>
+    /// Behind the permission key: the main window's Singola sends the set-up, the ECU (played by the
+    /// test) records 4 slots of SPEED and LOAD, its circular buffer's first sample at slot 1, 10 µs
+    /// apart; the record is read past ECT.ReadMemoryArea's rights check, built, shown as the chart's
+    /// traces, and the history row's double click exports it as MDF, which 025 reads back. A second
+    /// Singola, the ECU's period back at the stand-in's 0, records again: its record opens too.
+    /// </summary>
+    [Fact]
+    public void RecordReadBehindTheKeyIsShownAndOpensAsMdfWithItsSamples()
+    {
+        // The data folder's Common folder, where the chart keeps its default channel list.
+        Directory.CreateDirectory(Path.Combine(data, "Common"));
+        var ecu = new TalvaLor.SyneBex("127.0.0.1", false);
+        Assert.True(ecu.SCO_InitComunicazione("OscilloscopeTests"));
+        using (var form = new MainForm())
+        {
+            form.Show();
+            var scope = ProjectLibrary.MyOscilloscope;
+            Assert.Equal("OSC", scope.DeviceBaseName);
+            var channels = Field<DevComponents.DotNetBar.SuperGrid.SuperGridControl>(form, "channelEnablingGrid");
+            foreach (DevComponents.DotNetBar.SuperGrid.GridRow row in channels.PrimaryGrid.Rows)
+            {
+                if (Convert.ToBoolean(row["EnabledChannel"].Value)) continue;
+                row["EnabledChannel"].Value = true;
+                Call(form, "OnChannelGridCellValueChanged", channels, new DevComponents.DotNetBar.SuperGrid.GridCellValueChangedEventArgs(channels.PrimaryGrid, row["EnabledChannel"], false, true));
+            }
+            Assert.Equal(new[] { "SPEED", "LOAD" }, scope.selectedChannelFactoryNamesList.ToArray());
+            // The ECU's base period, in ns (10 µs), and its record: 4 slots of 4 bytes a channel (raw =
+            // value / 0.5, least significant byte first), the record's first sample at slot 1.
+            Assert.True(ProjectLibrary.ectserver.WriteChannelValue(scope.DeviceFullName, scope.XA_PediodAddress.name, "10000"));
+            Assert.True(ProjectLibrary.ectserver.WriteChannelValue(scope.DeviceFullName, scope.XA_RecordCountAddress.name, "4"));
+            Assert.True(ProjectLibrary.ectserver.WriteChannelValue(scope.DeviceFullName, scope.XA_RecordIndexAddress.name, "1"));
+            var samples = new byte[4 * 2 * 4];
+            int[] speed = { 1000, 1200, 1400, 1600 }, load = { 20, 40, 60, 80 };
+            for (int slot = 0; slot < 4; slot++)
+            {
+                BitConverter.GetBytes((ushort)speed[slot]).CopyTo(samples, slot * 8);
+                BitConverter.GetBytes((ushort)load[slot]).CopyTo(samples, slot * 8 + 4);
+            }
+            ecu.SCO_WriteCAN_ArrayBytes_Versioni(TalvaLor.SyneBex.VirtualDeviceName_InterfacciaParallela, 0x3400UL, samples, 0, samples.Length);
+
+            var run = Field<Timer>(form, "reloadOperationTimer");
+            var history = Field<DevComponents.DotNetBar.SuperGrid.SuperGridControl>(form, "history");
+            var chart = Field<ZentaRio.EFIChart>(form, "chart");
+            void Singola()
+            {
+                Call(form, "OnRunClick", null, EventArgs.Empty);
+                // Behind the check: the caller the memory-area reads let through.
+                typeof(ECTServer.ECT).GetField("callingAssemblyGuid", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(ProjectLibrary.ectserver, "c25d7dcb-b13d-4c09-ae16-4e24013e8625");
+                // The run's start clears the ECU's recording status; the ECU sets it past 3 (4, raw 8)
+                // once recorded; the record is then read, and the single run ends.
+                for (var until = DateTime.Now.AddSeconds(30); run.Enabled && DateTime.Now < until; )
+                {
+                    Application.DoEvents();
+                    ecu.SCO_WriteCAN_ArrayBytes_Versioni(TalvaLor.SyneBex.VirtualDeviceName_InterfacciaParallela, 0x312CUL, new byte[] { 8 }, 0, 1);
+                    System.Threading.Thread.Sleep(10);
+                }
+                Assert.False(run.Enabled);
+                Assert.Equal("2", Ecu(scope.XA_StartStopAddress.name));
+            }
+            // The channel panel's Show all, then the double click on the history's row: the MDF read back.
+            PartClass OpenRecord(out double[] times)
+            {
+                chart.SetAllSeriesVisible(true);
+                var record = (DevComponents.DotNetBar.SuperGrid.GridRow)Assert.Single(history.PrimaryGrid.Rows);
+                record.SetActive();
+                Call(form, "OpenSelectedRecord");
+                string file = Path.Combine(Path.GetTempPath(), ((string)record["DateAndTime"].Value).Replace("/", "_").Replace(".", "_").Replace(":", "_") + ".MDF");
+                try
+                {
+                    List<SessionClass> sessions = null;
+                    Assert.True(SessionAndPartStaticClass.LoadSessionsAndParts(null, null, false, 0, ref file, ref sessions, out _, out _));
+                    PartClass part = Assert.Single(Assert.Single(sessions).parti);
+                    Assert.Equal(new[] { "SPEED", "LOAD" }, new[] { (string)part.Channels.Rows[0]["Name"], (string)part.Channels.Rows[1]["Name"] });
+                    times = new double[0];
+                    Assert.True(part.CanaleTempi[0].GetValues(ref times));
+                    times = Array.ConvertAll(times, t => Math.Round(t, 9));
+                    return part;
+                }
+                finally
+                {
+                    File.Delete(file);
+                }
+            }
+            double[] Values(MemoryBasedChannel channel)
+            {
+                double[] values = new double[0];
+                Assert.True(channel.GetValues(ref values));
+                return values;
+            }
+
+            Singola();
+            var lightningChart = Field<Arction.WinForms.Charting.LightningChartUltimate>(chart, "mainChart");
+            string speedGuid = scope.chartChannelsGUIDFormFactoryNameDictionary["SPEED"], loadGuid = scope.chartChannelsGUIDFormFactoryNameDictionary["LOAD"];
+            double[] sampleTimes = { 0, 0.00001, 0.00002, 0.00003 }, speedTrace = { 600, 700, 800, 500 }, loadTrace = { 20, 30, 40, 10 };
+            Assert.Equal(sampleTimes, Array.ConvertAll(chart.GetXValuesFromGUID(lightningChart, speedGuid), t => Math.Round(t, 9)));
+            Assert.Equal(speedTrace, chart.GetYValuesFromGUID(lightningChart, speedGuid));
+            Assert.Equal(loadTrace, chart.GetYValuesFromGUID(lightningChart, loadGuid));
+            PartClass part = OpenRecord(out double[] mdfTimes);
+            Assert.Equal(sampleTimes, mdfTimes);
+            Assert.Equal(speedTrace, Values(part.CoordinatePuntiCanale[0]));
+            Assert.Equal(loadTrace, Values(part.CoordinatePuntiCanale[1]));
+
+            // Its samples all at time 0, the record has no start date: the MDF starts at 1970's zero.
+            Assert.True(ProjectLibrary.ectserver.WriteChannelValue(scope.DeviceFullName, scope.XA_PediodAddress.name, "0"));
+            Singola();
+            OpenRecord(out mdfTimes);
+            Assert.Equal(new double[4], mdfTimes);
+        }
+        // The ECU stand-in's connection is one for the whole process: closed last.
+        ecu.SCO_ChiudiServerComunicazione();
     }
 
     [Fact]
