@@ -90,6 +90,8 @@ Public Class MelriZaEditorObjectsTests
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
         Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         For Each add As String In adds
+            ' Each placed where the popup was opened, 120 px apart.
+            page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, 43 + 120 * Array.IndexOf(adds, add), 21, 0))
             AddThroughPicker(page, add, Sub(picker) TickChannel(picker, If(add = "WINEDITOR_POPUP_POT", "POT", "RPM")))
         Next
         page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
@@ -177,6 +179,18 @@ Public Class MelriZaEditorObjectsTests
         Dim made As List(Of TalvaLor.CtrlWinClass) = PageOnLine("WINEDITOR_POPUP_LED", "WINEDITOR_POPUP_POT")
         Poll(Function() made.All(Function(c) c.RisultatoUltimaLettura))
         Assert.Equal({42UL, 7UL}, made.Select(Function(c) c.Valore_ULONG_DaDevice).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub ReopenedPageShowsItsObjectsAtTheirPlacesWithTheirPolledValues()
+        Dim made As List(Of TalvaLor.CtrlWinClass) = PageOnLine("WINEDITOR_POPUP_MEASURE", "WINEDITOR_POPUP_LED", "WINEDITOR_POPUP_POT", "WINEDITOR_POPUP_GAUGE")
+        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(made(0).windowindex)
+        Poll(Function() made.All(Function(c) c.RisultatoUltimaLettura))
+        ' Measure (2), LED (4), gauge (5) and pot (6) where they were placed.
+        Dim shown As Control() = made.Select(Function(c) CType(page.ControlsByKey(c.MyKeyInCollection), Control)).ToArray()
+        Assert.Equal({New Point(40, 24), New Point(160, 24), New Point(400, 24), New Point(280, 24)}, shown.Select(Function(c) c.Location).ToArray())
+        Dim measure As MelriZa.Controllo_tipo_misura = CType(shown(0), MelriZa.Controllo_tipo_misura)
+        Assert.Equal("42", measure.MyValue.Text.Trim())
     End Sub
 
     <Fact>

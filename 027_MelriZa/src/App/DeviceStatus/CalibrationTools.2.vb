@@ -1766,12 +1766,15 @@ Partial Module CalibrationTools
             Dim cachedCtrl As CtrlWinClass
             Dim potControl As MelriZa.Controllo_tipo_potenziometro
             For Each cachedCtrl In MelriZaCommonModule.ControlCache(winIndex).Values
+                ' Each control is placed and laid out on the window, as a calibration page's are
+                ' (OpenDatabaseWindow): BuildControl leaves a measure hidden at 0,0.
+                MelriZaCommonModule.ItemControllers(winIndex).LayoutDisplayControl(True, cachedCtrl, -1, False, True, True)
 
                 Select Case cachedCtrl.tipo
 
                     Case 6
 
-                        ' Only sliders need work once the window exists. Their potentiometer
+                        ' Sliders need more work once the window exists. Their potentiometer
                         ' control is fetched from the window, and calibration is loaded when the
                         ' control has a calibration password and a valid calibration type. The
                         ' knob is then bound to its channel.
