@@ -77,6 +77,16 @@ Public Class MelriZaDisplayTests
         Next
     End Sub
 
+    ' A device made from the shipped template, as the device manager makes it, its channels keyed
+    ' by their static table index (TabAdr), as the device editor numbers them and the pages find them.
+    Friend Shared Sub WriteTemplateDevice()
+        Dim device As New DataSet
+        device.ReadXml(Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "Templates", "template.XML"))
+        If Not device.Tables("Channels").Columns.Contains("TabAdr") Then device.Tables("Channels").Columns.Add("TabAdr", GetType(Integer))
+        Directory.CreateDirectory(Path.Combine("DEVICE", "ENGINE.DEV"))
+        device.WriteXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
+    End Sub
+
     ' An empty page as the display list's New page makes it (slot 0, USER\<profile>.USR\PAGE.WIN).
     Private Function NewPage() As VEAXKUri1SumupvQThgK.DisplayController
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
@@ -121,10 +131,7 @@ Public Class MelriZaDisplayTests
 
     <Fact>
     Public Sub PageWithGaugeAndMeasureIsSavedAndOpenedBack()
-        ' A device made from the shipped template, as the device manager makes it.
-        Dim templateFile As String = Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "Templates", "template.XML")
-        Directory.CreateDirectory(Path.Combine("DEVICE", "ENGINE.DEV"))
-        File.Copy(templateFile, Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"))
+        WriteTemplateDevice()
         AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, Nothing, AppContext.AppContext.AlterDeviceMode, "TEST", False, False, False)
         Dim page As VEAXKUri1SumupvQThgK.DisplayController = NewPage()
         Dim base, model, device As String

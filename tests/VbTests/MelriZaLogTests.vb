@@ -129,9 +129,7 @@ Public Class MelriZaLogTests
     ' A page with a measure of a device channel (1 byte at &H2000 through the ECU's static table),
     ' opened on line and its log enabled; returns the measure.
     Private Shared Function LoggedPageOnLine() As TalvaLor.CtrlWinClass
-        Dim templateFile As String = Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "Templates", "template.XML")
-        Directory.CreateDirectory(Path.Combine("DEVICE", "ENGINE.DEV"))
-        File.Copy(templateFile, Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"))
+        MelriZaDisplayTests.WriteTemplateDevice()
         AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, Nothing, AppContext.AppContext.AlterDeviceMode, "TEST", False, False, False)
         WriteEcuMemory(0, {0, 0, &H10, 0})
         WriteEcuMemory(&H1000, {0, 0, &H20, 0, 1, 0})

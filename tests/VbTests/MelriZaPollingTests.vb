@@ -35,10 +35,7 @@ Public Class MelriZaPollingTests
 
     <Fact>
     Public Sub ChannelReadFromTheEcuLandsInThePagesMeasure()
-        ' A device made from the shipped template, as the device manager makes it.
-        Dim templateFile As String = Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "Templates", "template.XML")
-        Directory.CreateDirectory(Path.Combine("DEVICE", "ENGINE.DEV"))
-        File.Copy(templateFile, Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"))
+        MelriZaDisplayTests.WriteTemplateDevice()
         AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, Nothing, AppContext.AppContext.AlterDeviceMode, "TEST", False, False, False)
         MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
         MelriZaCommonModule.ControlCache.Clear()
