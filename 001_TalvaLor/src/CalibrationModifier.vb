@@ -3920,12 +3920,17 @@ RipristinoRichiestaPWFrommodifiche: 'routine per ripristinare la rich. pwd dopo 
 
 #Region " Controllo sulle Read Static Table degli altri coo "
     ''' <summary>
-    ''' Forwards to the device manager. Without one it reads False and setting it has no effect.
+    ''' Forwards to the device manager. Without one, or once its program (the main menu) has ended,
+    ''' it reads False and setting it has no effect.
     ''' </summary>
     Public Property SkipCommunicationCheckBecauseAWritingOperationIsBeingDone() As Boolean
         Get
             If Me.MyRemotableInterface IsNot Nothing Then
-                Return Me.MyRemotableInterface.SkipCommunicationCheck
+                Try
+                    Return Me.MyRemotableInterface.SkipCommunicationCheck
+                Catch ex As System.Runtime.Remoting.RemotingException
+                    Return False
+                End Try
             Else
                 Return False
             End If

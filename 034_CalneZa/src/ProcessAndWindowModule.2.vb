@@ -66,12 +66,14 @@ Partial Public Module ProcessAndWindowModule
 
     ''' <summary>
     ''' The name of the program the process runs. Under Mono every managed program's process is
-    ''' named after the runtime (mono-sgen); its program is the .exe on its command line.
+    ''' named after the runtime (mono-sgen); its program is the .exe on its command line. A process
+    ''' that has ended since the list was taken has no name ("").
     ''' </summary>
     Public Function ProgramNameOfProcess(ByVal p As Process) As String
-        Dim name As String = p.ProcessName
-        If Not name.StartsWith("mono") Then Return name
+        Dim name As String = ""
         Try
+            name = p.ProcessName
+            If Not name.StartsWith("mono") Then Return name
             For Each arg As String In IO.File.ReadAllText("/proc/" & p.Id & "/cmdline").Split(ChrW(0))
                 If arg.EndsWith(".exe", StringComparison.OrdinalIgnoreCase) Then
                     arg = arg.Substring(arg.LastIndexOfAny(New Char() {"/"c, "\"c}) + 1)

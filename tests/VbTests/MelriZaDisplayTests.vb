@@ -179,3 +179,62 @@ Public Class MelriZaDisplayTests
     End Sub
 
 End Class
+
+' 027 MelriZa: the main menu's close, its WM_ECTDN_CLOSE on the display's message window (as its
+' WindowNotifier.CloseAllWindows sends it), ends the program as its own exit does, the main menu's
+' device-database server having ended with it.
+Public Class MelriZaMainMenuCloseTests
+    Implements IClassFixture(Of MelriZaMainWindow)
+
+    Public Sub New(ByVal start As MelriZaMainWindow)
+        Dim folder As String = Path.Combine(start.DataDir, Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Environment.CurrentDirectory = folder
+        MelriZaCommonModule.OperatorName = "L1"
+        AppContext.AppContext.ExportDataWindowEnabled = True
+        AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, Nothing, AppContext.AppContext.AlterDeviceMode, "TEST", False, False, False)
+        MelriZaCommonModule.ControlCache.Clear()
+        MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
+    End Sub
+
+    <Fact>
+    Public Sub MainMenusCloseEndsTheProgramWritingItsWorkspace()
+        ' A page of a text, saved in the profile's folder and open in the fixed area.
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        page.HandlePopupCommand("WINEDITOR_POPUP_TEXT")
+        page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
+        Dim saved As String = MelriZaCommonModule.FormStates(0).Databasepath & "\PAGE.WDBX"
+        MelriZaDisplayTests.ClosePages()
+        MelriZaCommonModule.ControlCache.Clear()
+        MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
+        Assert.Equal(0, CalibrationTools.OpenDeviceWindow(saved, True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, ""))
+        ' The program as its start leaves it (run from its exe, its remoting client and about box),
+        ' its device-database link to a server that is no longer there.
+        AppContext.AppContext.RunningFromExe = True
+        AppContext.AppContext.RemotingHost = New RemoteDeviceManagementStartStop.RemoteDeviceManagementStartStopClass()
+        Dim link As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface = Nothing
+        AppContext.AppContext.RemotingHost.InitRemoting(link)
+        AppContext.AppContext.ModalDialogForm = New CalneZa.AboutBox(New ApplicationServices.AssemblyInfo(GetType(MelriZa.frmMDI).Assembly))
+        link = CType(Activator.GetObject(GetType(RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface), "ipc://EFIECTIPCPortEnded/EFIECTXMLServer"), RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface)
+        AppContext.AppContext.GridFilterService = New TalvaLor.CalibrationModifier(link, CalibrationMessaging.CalibrationNotifier.GetDisplayManagerWindowName(), MelriZa.StartupModule.ApplicationID)
+        Dim main As Form = AppContext.AppContext.MainForm
+        Try
+            Dim messaging As NativeWindow = CType(GetType(MelriZa.frmMDI).Assembly.GetType("MainWindow.MainWindowModule").GetField("_windowMessaging", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing), NativeWindow)
+            Dim close As Message = Message.Create(messaging.Handle, CalneZa.CommonModuleAC.WM_ECTDN_CLOSE, IntPtr.Zero, IntPtr.Zero)
+            GetType(MelriZa.clsWindowMessaging).GetMethod("WndProc", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(messaging, New Object() {close})
+            Dim deadline As Date = Now.AddSeconds(10)
+            Do While Not main.IsDisposed AndAlso Now < deadline
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            Loop
+        Finally
+            AppContext.AppContext.RunningFromExe = False
+        End Try
+        Assert.True(main.IsDisposed)
+        ' The fixed area's workspace names the open page.
+        Dim workspace As New DataSet
+        workspace.ReadXml(DisplayWorkspace.WorkspaceModule.GetUserWorkspaceFile(""))
+        Assert.Equal("PAGE", CStr(Assert.Single(workspace.Tables("DisplayContents").Rows.Cast(Of DataRow)())("DisplayName")))
+    End Sub
+End Class

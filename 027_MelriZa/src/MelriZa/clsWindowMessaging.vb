@@ -157,7 +157,8 @@ Public Class clsWindowMessaging
                 'ETECT4-703
 
             Case CommonModuleAC.WM_ECTDN_CLOSE
-                AppContext.AppContext.MainForm.MainToolStrip.Enabled = True
+                ' The end timer closes the main window, as its own exit does.
+                AppContext.AppContext.MainForm.EndTimer.Enabled = True
 
             Case CommonModuleAC.WM_ECTDN_NOTIFY_REQUEST
                 'avvisa quando sta per chiudere e esistono impianti da preservare: qua si va a controllare se anche gli altri display sono tutti pronti e fare o meno il close
