@@ -191,6 +191,24 @@ Public Class MelriZaEditorObjectsTests
         Assert.Equal({New Point(40, 24), New Point(160, 24), New Point(400, 24), New Point(280, 24)}, shown.Select(Function(c) c.Location).ToArray())
         Dim measure As MelriZa.Controllo_tipo_misura = CType(shown(0), MelriZa.Controllo_tipo_misura)
         Assert.Equal("42", measure.MyValue.Text.Trim())
+        ' The pot's value (POT, 7, and its unit) in a box as wide as the pot.
+        Dim pot As MelriZa.Controllo_tipo_potenziometro = CType(shown(3), MelriZa.Controllo_tipo_potenziometro)
+        Assert.Equal("7 rpm", pot.MyPotValue.Text)
+        Assert.Equal(pot.Width, pot.MyPotValue.Width)
+    End Sub
+
+    <Fact>
+    Public Sub LedLightsOnlyOutsideItsThresholds()
+        Dim led As TalvaLor.CtrlWinClass = Assert.Single(PageOnLine("WINEDITOR_POPUP_LED"))
+        ' The thresholds as the properties window sets them (0 and 100); a new LED's are 0 and 0, so it never lights.
+        led.LedLimMinIng = 0
+        led.LedLimMaxIng = 100
+        Poll(Function() led.RisultatoUltimaLettura)
+        Assert.False(led.LedCondition)
+        ' RPM at 200.
+        MelriZaPollingTests.WriteEcuMemory(&H2000, {200})
+        Poll(Function() led.LedCondition)
+        Assert.True(led.LedCondition)
     End Sub
 
     <Fact>

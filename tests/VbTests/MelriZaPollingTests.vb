@@ -26,7 +26,7 @@ Public Class MelriZaPollingTests
     End Sub
 
     ' Bytes put into the ECU's memory (the ECU stand-in's image file in the temp folder).
-    Private Shared Sub WriteEcuMemory(ByVal address As Long, ByVal bytes() As Byte)
+    Friend Shared Sub WriteEcuMemory(ByVal address As Long, ByVal bytes() As Byte)
         Using image As New FileStream(Path.Combine(Path.GetTempPath(), "EcbClientDLL-ecu.img"), FileMode.OpenOrCreate, FileAccess.Write, FileShare.ReadWrite)
             image.Seek(address, SeekOrigin.Begin)
             image.Write(bytes, 0, bytes.Length)

@@ -13,10 +13,11 @@ Public Class Controllo_tipo_potenziometro
 
     Public CtrlWinKey As String
     Public ReadOnly MyLayout As New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 2, .RowCount = 1}
-    Public ReadOnly MyCursorLayout As New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 1, .RowCount = 3}
-    Public ReadOnly MyPotTitle As New DevComponents.DotNetBar.LabelX With {.Dock = DockStyle.Fill, .TextAlign = ContentAlignment.MiddleCenter}
-    Public ReadOnly MyPotValue As New TextBox With {.Dock = DockStyle.Fill, .TextAlign = HorizontalAlignment.Center, .ReadOnly = True}
-    Public ReadOnly MyCursor As New GaugeControl With {.Dock = DockStyle.Fill}
+    ' The title, cursor and value fill the width the display's layout gives the column (SetOrientation), with no margins.
+    Public ReadOnly MyCursorLayout As New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 1, .RowCount = 3, .Margin = Padding.Empty}
+    Public ReadOnly MyPotTitle As New DevComponents.DotNetBar.LabelX With {.Dock = DockStyle.Fill, .TextAlign = ContentAlignment.MiddleCenter, .Margin = Padding.Empty}
+    Public ReadOnly MyPotValue As New TextBox With {.Dock = DockStyle.Fill, .TextAlign = HorizontalAlignment.Center, .ReadOnly = True, .Margin = Padding.Empty}
+    Public ReadOnly MyCursor As New GaugeControl With {.Dock = DockStyle.Fill, .Margin = Padding.Empty}
     Public ReadOnly MySideGrid As New CalneZa.DBDataGridView With {.Dock = DockStyle.Fill, .AllowUserToAddRows = False, .Visible = False}
 
     Public Property MyValueText As String
@@ -106,6 +107,7 @@ Public Class Controllo_tipo_potenziometro
         MyCursor.LinearScales.Add(scale)
         scale.Pointers.Add(New GaugePointer With {.Name = "State"})
         scale.Pointers.Add(New GaugePointer With {.Name = "Value"})
+        MyCursorLayout.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 100))
         MyCursorLayout.RowStyles.Add(New RowStyle(SizeType.Absolute, 20))
         MyCursorLayout.RowStyles.Add(New RowStyle(SizeType.Percent, 100))
         MyCursorLayout.RowStyles.Add(New RowStyle(SizeType.Absolute, 20))
