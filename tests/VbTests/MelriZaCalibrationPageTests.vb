@@ -155,6 +155,10 @@ Public Class MelriZaCalibrationPageTests
             shown.Clear()
             DisplayWorkspace.WorkspaceModule.LoadWorkspace()
             Assert.Single(shown)
+            ' Its text, among the shipped menu texts under the ID the workspace asks for.
+            Dim texts As New DataSet
+            texts.ReadXml(Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "lang", "MelriZa.SDBX"))
+            Assert.Contains("%s", CStr(Assert.Single(texts.Tables("MsgBox").Select("ID = 'MSG" & CInt(DisplayWorkspace.Language_String.Identifier.FILE_NOT_FOUND) & "'"))("L1")))
             Assert.DoesNotContain(MelriZaCommonModule.FormStates, Function(f) f.Loaded)
         Finally
             closer.Dispose()
