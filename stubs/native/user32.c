@@ -221,3 +221,6 @@ int GetForegroundWindow(void) { return 0; }
 int SetWindowPos(void *hWnd, void *after, int x, int y, int cx, int cy, unsigned int flags) {
     (void)hWnd; (void)after; (void)x; (void)y; (void)cx; (void)cy; (void)flags; return 1;
 }
+/* Hiding a text box's caret (a display's measure, when it gets the focus): the text boxes of this
+ * process are Mono's own, which draws their caret itself, so nothing is hidden and the call says so. */
+int HideCaret(void *hWnd) { (void)hWnd; return 0; }
