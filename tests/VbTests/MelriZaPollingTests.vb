@@ -26,7 +26,7 @@ Public Class MelriZaPollingTests
     End Sub
 
     ' Bytes put into the ECU's memory (the ECU stand-in's image file in the temp folder).
-    Private Shared Sub WriteEcuMemory(ByVal address As Long, ByVal bytes() As Byte)
+    Friend Shared Sub WriteEcuMemory(ByVal address As Long, ByVal bytes() As Byte)
         Using image As New FileStream(Path.Combine(Path.GetTempPath(), "EcbClientDLL-ecu.img"), FileMode.OpenOrCreate, FileAccess.Write, FileShare.ReadWrite)
             image.Seek(address, SeekOrigin.Begin)
             image.Write(bytes, 0, bytes.Length)
@@ -35,10 +35,7 @@ Public Class MelriZaPollingTests
 
     <Fact>
     Public Sub ChannelReadFromTheEcuLandsInThePagesMeasure()
-        ' A device made from the shipped template, as the device manager makes it.
-        Dim templateFile As String = Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "Templates", "template.XML")
-        Directory.CreateDirectory(Path.Combine("DEVICE", "ENGINE.DEV"))
-        File.Copy(templateFile, Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"))
+        MelriZaDisplayTests.WriteTemplateDevice()
         AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, Nothing, AppContext.AppContext.AlterDeviceMode, "TEST", False, False, False)
         MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
         MelriZaCommonModule.ControlCache.Clear()
