@@ -190,6 +190,21 @@ Public Class MainMenuTests
     End Sub
 
     <Fact>
+    Public Sub TheEditorsEndNoticeClearsTheLaunchersGuard()
+        ' The guard Calibrazioni sets when it starts the editor, and the main menu's message window.
+        MainMenuStartup.IsSampling = True
+        CommonModuleAC.Register_WM_ECTDN_x()
+        Dim messaging As New ECTMainMenu.ClsWindowMessaging
+        ' The editor's end notice, as the user32 stand-in posts it from the editor's process into this one's windows.
+        Dim post As Reflection.MethodInfo = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethods(Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).First(Function(m) m.Name = "PostMessage" AndAlso m.GetParameters().Length = 4)
+        post.Invoke(Nothing, New Object() {messaging.Handle, [Enum].ToObject(post.GetParameters()(1).ParameterType, CommonModuleAC.WM_ECTDN_NOTIFY), New IntPtr(MessageModule.Message_Group.MSGGRP_CALIB_EDITOR), IntPtr.Zero})
+        Application.DoEvents()
+        messaging.Dispose()
+        Assert.False(MainMenuStartup.IsSampling)
+        Assert.True(MainMenuStartup.IsToolExited)
+    End Sub
+
+    <Fact>
     Public Sub TheLoadedServerLibraryIsFoundInItsFolder()
         ' The diagnostics export's server start reads the version of EcbClientDLL where it was
         ' loaded from: the stand-in carries none, so the server program is the one to start.

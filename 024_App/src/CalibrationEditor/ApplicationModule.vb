@@ -594,6 +594,8 @@ Module ApplicationModule
     End If
 
     My.Forms.MainWindow.Enabled = True
+    ' The main timer serves the other tools' requests and tells the main menu the editor runs.
+    My.Forms.MainWindow.GetMainTimer().Enabled = True
     ' Only phase 1 advances to 2. Any other phase value is left unchanged.
     If (AppWindowState.CalibrationProgressMonitor.CloseMode = 1) Then
       AppWindowState.CalibrationProgressMonitor.CloseMode = 2

@@ -46,7 +46,13 @@ Public Class clsWindowMessaging
                 ' The main menu waits for the export file, so it is written at once.
                 CalibrationWorkspace.WorkspaceStorage.ExportWorkspace()
             Case CommonModuleAC.WM_ECTDN_CLOSE
-                AppForms.AppRoot.MainForms.MainWindow.Close()
+                ' Mono closes no disabled window, and the window is disabled under the start's
+                ' Opener: the dialogs over it are cancelled, and the end timer closes the window
+                ' once it is enabled again.
+                For Each dialog As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal).ToList()
+                    dialog.Close()
+                Next
+                AppForms.AppRoot.MainForms.MainWindow.GetEndTimer().Enabled = True
             Case CommonModuleAC.WM_ECTDN_RESET_DEVICE_LIST, CommonModuleAC.WM_ECTDN_RELOAD_DEVICE
                 CalibrationProgressMonitor.DeviceListChanged = True
             Case CommonModuleAC.WM_ECTDN_CALIBRATIONCOMMONGRAPHICPARAMETERCHANGED
