@@ -12,12 +12,18 @@ Partial Public Module ProcessAndWindowModule
         Return FindProcessByWindowNameBool(lpWindowName)
     End Function
 
+    ''' <summary>
+    ''' Mono names every managed process after the runtime: a program is found by its own name
+    ''' (ProgramNameOfProcess).
+    ''' </summary>
     Public Function ProcessDefinedByProcessNameExists(ByVal ProcessName As String) As Boolean
-        Return Process.GetProcessesByName(ProcessName).Length > 0
+        Return FindProcessByWindowNameBool(ProcessName)
     End Function
 
     ''' <summary>
     ''' The main window of the first process whose main window title starts with TitleStart, or zero.
+    ''' Mono gives every main window title as "null": there the window titled TitleStart is found
+    ''' through FindWindow while its program runs (GetProcessNameFromWindowName).
     ''' </summary>
     Public Function FindProcessByStringBeginOfMainwindow(ByVal TitleStart As String) As IntPtr
         For Each p As Process In Process.GetProcesses()
@@ -26,7 +32,7 @@ Partial Public Module ProcessAndWindowModule
             Catch ex As Exception
             End Try
         Next
-        Return IntPtr.Zero
+        Return FindProcessByWindowName(Nothing, TitleStart)
     End Function
 
     Public Function MainManuModuleIsNOTRunning() As Boolean

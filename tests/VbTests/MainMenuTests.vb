@@ -205,6 +205,19 @@ Public Class MainMenuTests
     End Sub
 
     <Fact>
+    Public Sub ARunningChartingToolIsFoundByItsProgram()
+        ' Mono runs every program as mono-sgen: a program named WelneRex.exe (the C# shell, waiting for its input) runs as the charting tool would.
+        Dim program As String = Path.Combine(start.DataDir, "WelneRex.exe")
+        File.Copy("/usr/lib/mono/4.5/csharp.exe", program)
+        Dim tool As Process = Process.Start(New ProcessStartInfo("mono", program) With {.UseShellExecute = False, .RedirectStandardInput = True})
+        Try
+            Assert.True(Threading.SpinWait.SpinUntil(Function() ProcessAndWindowModule.ProcessDefinedByProcessNameExists(ConstModule.WelneRex_processname), 10000))
+        Finally
+            tool.Kill()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TheLoadedServerLibraryIsFoundInItsFolder()
         ' The diagnostics export's server start reads the version of EcbClientDLL where it was
         ' loaded from: the stand-in carries none, so the server program is the one to start.

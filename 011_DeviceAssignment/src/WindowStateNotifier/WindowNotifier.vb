@@ -184,13 +184,14 @@ Namespace WindowStateNotifier
                 MessageModule.SuperSendMessage(MsgWindow, CommonModuleAC.WM_ECTDN_CLOSE, 0, 0)
             End If
 
-            ' Matched by title prefix and repeated until nothing is found. This requires each
-            ' window to be gone before the next lookup, or the same handle comes back and the loop
-            ' keeps going.
+            ' Matched by title prefix and repeated until nothing is found: the same handle comes
+            ' back until its window is gone. The send does not wait for the tool here (user32
+            ' stand-in), so each round waits a tenth of a second, or the messages flood the tool.
             Do
                 MsgWindow = ProcessAndWindowModule.FindProcessByStringBeginOfMainwindow("ECT Charting Tool")
                 If MsgWindow.ToInt32 <> 0 Then
                     MessageModule.SuperSendMessage(MsgWindow, CommonModuleAC.WM_ECTDN_CLOSE, 0, 0)
+                    System.Threading.Thread.Sleep(100)
                 End If
             Loop Until MsgWindow.ToInt32 = 0
 
@@ -200,6 +201,7 @@ Namespace WindowStateNotifier
                 MsgWindow = ProcessAndWindowModule.FindProcessByStringBeginOfMainwindow("ECT Oscilloscope")
                 If MsgWindow.ToInt32 <> 0 Then
                     MessageModule.SuperSendMessage(MsgWindow, CommonModuleAC.WM_ECTDN_CLOSE, 0, 0)
+                    System.Threading.Thread.Sleep(100)
                 End If
             Loop Until MsgWindow.ToInt32 = 0
 
