@@ -140,6 +140,18 @@ Public Class MainMenuTests
     End Sub
 
     <Fact>
+    Public Sub ASavedDescriptionIsShownAgainWithItsProfile()
+        Call New ProfileSelection.ProfileSelectionForm().CreateProfile("TESTD")
+        Dim profiles As New ProfileSelection.ProfileSelectionForm
+        profiles.ListaNomi.Text = "TESTD"
+        profiles.Descrizione.Text = "Bench 2"
+        profiles.SaveProfileDescription()
+        profiles.Descrizione.Text = ""
+        profiles.LoadSelectedProfile()
+        Assert.Equal("Bench 2", profiles.Descrizione.Text)
+    End Sub
+
+    <Fact>
     Public Sub SettingsAreSavedAndReadBack()
         Dim settings As New ECTMainMenu.Settings
         settings.Show()

@@ -418,7 +418,7 @@ Partial Friend Class ProfileSelectionForm
         _name = UCase(Trim(PULISCI_STRINGA(_name, False)))
         If _name = "" Then Exit Sub
         Dim _infotext As String = ""
-        ProfileModule.UpdateProfileDescription(_name, _infotext)
+        ProfileModule.TryGetProfileInfo(_name, _infotext, 0)
         Descrizione.Text = _infotext
 
         ' The form is disabled so that no input reaches it while the device and workspace lists
