@@ -152,6 +152,18 @@ Public Class MainMenuTests
     End Sub
 
     <Fact>
+    Public Sub ADeletedProfileLeavesTheRecentProfiles()
+        Call New ProfileSelection.ProfileSelectionForm().CreateProfile("TESTE")
+        Call New ProfileSelection.ProfileSelectionForm().CreateProfile("TESTF")
+        Dim profiles As New ProfileSelection.ProfileSelectionForm
+        profiles.ListaNomi.Text = "TESTE"
+        MainMenuStart.AnswerNextDialog("Yes")
+        profiles.DeleteProfileFolder(profiles, profiles.ListaNomi)
+        Assert.False(ProfileModule.TryGetProfileInfo("TESTE", "", 0))
+        Assert.True(ProfileModule.TryGetProfileInfo("TESTF", "", 0))
+    End Sub
+
+    <Fact>
     Public Sub SettingsAreSavedAndReadBack()
         Dim settings As New ECTMainMenu.Settings
         settings.Show()

@@ -234,6 +234,8 @@ Partial Friend Class ProfileSelectionForm
                 If ListaNomi.SelectedIndex < 0 Then ListaNomi.SelectedIndex = 0
             End If
         End If
+        ' The recent profiles (USER\mru.PRLX) follow the folders: deleted and renamed ones leave it.
+        ProfileModule.SyncProfilesWithFiles(_directory_list)
         ListaNomi.Enabled = True
     End Sub
 
