@@ -66,7 +66,7 @@ Partial Class CompressionForm
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.Name = "CompressionForm"
-        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         Me.Text = "XIP"
         Me.ResumeLayout(False)
 

@@ -227,7 +227,7 @@ Partial Friend Class AssignDeviceForm
         Me.Name = "AssignDevice"
         Me.RightToLeft = System.Windows.Forms.RightToLeft.No
         Me.ShowInTaskbar = False
-        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         Me.Text = "-"
         Me.DaFrame.ResumeLayout(False)
         CType(Me.MappaDevice, System.ComponentModel.ISupportInitialize).EndInit()
