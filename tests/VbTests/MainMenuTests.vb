@@ -140,6 +140,30 @@ Public Class MainMenuTests
     End Sub
 
     <Fact>
+    Public Sub ASavedDescriptionIsShownAgainWithItsProfile()
+        Call New ProfileSelection.ProfileSelectionForm().CreateProfile("TESTD")
+        Dim profiles As New ProfileSelection.ProfileSelectionForm
+        profiles.ListaNomi.Text = "TESTD"
+        profiles.Descrizione.Text = "Bench 2"
+        profiles.SaveProfileDescription()
+        profiles.Descrizione.Text = ""
+        profiles.LoadSelectedProfile()
+        Assert.Equal("Bench 2", profiles.Descrizione.Text)
+    End Sub
+
+    <Fact>
+    Public Sub ADeletedProfileLeavesTheRecentProfiles()
+        Call New ProfileSelection.ProfileSelectionForm().CreateProfile("TESTE")
+        Call New ProfileSelection.ProfileSelectionForm().CreateProfile("TESTF")
+        Dim profiles As New ProfileSelection.ProfileSelectionForm
+        profiles.ListaNomi.Text = "TESTE"
+        MainMenuStart.AnswerNextDialog("Yes")
+        profiles.DeleteProfileFolder(profiles, profiles.ListaNomi)
+        Assert.False(ProfileModule.TryGetProfileInfo("TESTE", "", 0))
+        Assert.True(ProfileModule.TryGetProfileInfo("TESTF", "", 0))
+    End Sub
+
+    <Fact>
     Public Sub SettingsAreSavedAndReadBack()
         Dim settings As New ECTMainMenu.Settings
         settings.Show()
@@ -187,6 +211,34 @@ Public Class MainMenuTests
         ToolLauncher.LaunchDisplays("")
         Assert.False(MainMenuStartup.IsExtendedLogging)
         Assert.False(ToolLauncher.IsToolEnabled(3))
+    End Sub
+
+    <Fact>
+    Public Sub TheEditorsEndNoticeClearsTheLaunchersGuard()
+        ' The guard Calibrazioni sets when it starts the editor, and the main menu's message window.
+        MainMenuStartup.IsSampling = True
+        CommonModuleAC.Register_WM_ECTDN_x()
+        Dim messaging As New ECTMainMenu.ClsWindowMessaging
+        ' The editor's end notice, as the user32 stand-in posts it from the editor's process into this one's windows.
+        Dim post As Reflection.MethodInfo = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethods(Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).First(Function(m) m.Name = "PostMessage" AndAlso m.GetParameters().Length = 4)
+        post.Invoke(Nothing, New Object() {messaging.Handle, [Enum].ToObject(post.GetParameters()(1).ParameterType, CommonModuleAC.WM_ECTDN_NOTIFY), New IntPtr(MessageModule.Message_Group.MSGGRP_CALIB_EDITOR), IntPtr.Zero})
+        Application.DoEvents()
+        messaging.Dispose()
+        Assert.False(MainMenuStartup.IsSampling)
+        Assert.True(MainMenuStartup.IsToolExited)
+    End Sub
+
+    <Fact>
+    Public Sub ARunningChartingToolIsFoundByItsProgram()
+        ' Mono runs every program as mono-sgen: a program named WelneRex.exe (the C# shell, waiting for its input) runs as the charting tool would.
+        Dim program As String = Path.Combine(start.DataDir, "WelneRex.exe")
+        File.Copy("/usr/lib/mono/4.5/csharp.exe", program)
+        Dim tool As Process = Process.Start(New ProcessStartInfo("mono", program) With {.UseShellExecute = False, .RedirectStandardInput = True})
+        Try
+            Assert.True(Threading.SpinWait.SpinUntil(Function() ProcessAndWindowModule.ProcessDefinedByProcessNameExists(ConstModule.WelneRex_processname), 10000))
+        Finally
+            tool.Kill()
+        End Try
     End Sub
 
     <Fact>

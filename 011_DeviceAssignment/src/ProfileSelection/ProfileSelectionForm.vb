@@ -234,6 +234,8 @@ Partial Friend Class ProfileSelectionForm
                 If ListaNomi.SelectedIndex < 0 Then ListaNomi.SelectedIndex = 0
             End If
         End If
+        ' The recent profiles (USER\mru.PRLX) follow the folders: deleted and renamed ones leave it.
+        ProfileModule.SyncProfilesWithFiles(_directory_list)
         ListaNomi.Enabled = True
     End Sub
 
@@ -418,7 +420,7 @@ Partial Friend Class ProfileSelectionForm
         _name = UCase(Trim(PULISCI_STRINGA(_name, False)))
         If _name = "" Then Exit Sub
         Dim _infotext As String = ""
-        ProfileModule.UpdateProfileDescription(_name, _infotext)
+        ProfileModule.TryGetProfileInfo(_name, _infotext, 0)
         Descrizione.Text = _infotext
 
         ' The form is disabled so that no input reaches it while the device and workspace lists
