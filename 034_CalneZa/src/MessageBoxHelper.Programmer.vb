@@ -105,12 +105,13 @@ Partial Public Module MessageModule
         End Sub
 
         ''' <summary>
-        ''' The full path of the selected folder; "" when none is selected.
+        ''' The full path of the selected folder ("\" for the file system's root); "" when none is selected.
         ''' </summary>
         Public Shared Function GetTreePath(grid As SuperGridControl) As String
             Dim row As GridRow = grid.PrimaryGrid.ActiveRow
             If row Is Nothing OrElse row.Tag Is Nothing Then Return ""
-            Return NormalizeSlash(CStr(row.Tag)).TrimEnd("\"c, "/"c)
+            Dim path As String = NormalizeSlash(CStr(row.Tag)).TrimEnd("\"c, "/"c)
+            Return If(path = "", "\", path)
         End Function
 
         ''' <summary>

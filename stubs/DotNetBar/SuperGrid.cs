@@ -333,13 +333,20 @@ namespace DevComponents.DotNetBar.SuperGrid
     /// <summary>The grid control: PrimaryGrid holds the data, a DataGridView shows it and reports edits, clicks and selection.</summary>
     public class SuperGridControl : Control, ISupportInitialize
     {
-        readonly DataGridView view = new DataGridView
+        /// <summary>The DataGridView that shows the grid: the current cell it takes when it binds again (its window made, its binding context set: its first row) is no activation.</summary>
+        sealed class ShownGrid : DataGridView
+        {
+            internal bool Rebinding;
+            protected override void OnHandleCreated(EventArgs e) { Rebinding = true; try { base.OnHandleCreated(e); } finally { Rebinding = false; } }
+            protected override void OnBindingContextChanged(EventArgs e) { Rebinding = true; try { base.OnBindingContextChanged(e); } finally { Rebinding = false; } }
+        }
+        readonly ShownGrid view = new ShownGrid
         {
             Dock = DockStyle.Fill, AllowUserToAddRows = false, AllowUserToDeleteRows = false, AllowUserToResizeRows = false,
             SelectionMode = DataGridViewSelectionMode.FullRowSelect, RowHeadersWidth = 24, BackgroundColor = SystemColors.Window
         };
         GridPanel primary;
-        bool dirty = true, columnsDirty = true, pending, syncing, activating;
+        bool dirty = true, columnsDirty = true, pending, syncing, activating, moving;
         GridCell lastActive;
 
         public SuperGridControl()
@@ -351,11 +358,15 @@ namespace DevComponents.DotNetBar.SuperGrid
             view.CurrentCellDirtyStateChanged += (s, e) => { if (view.IsCurrentCellDirty && view.CurrentCell is DataGridViewCheckBoxCell) view.CommitEdit(DataGridViewDataErrorContexts.Commit); };
             view.CurrentCellChanged += (s, e) =>
             {
-                if (syncing) return;
-                var cell = CurrentGridCell();
+                if (syncing || view.Rebinding || view.CurrentCell == null) return;
+                var cell = CellAt(view.CurrentCell.RowIndex, view.CurrentCell.ColumnIndex);
                 if (cell == lastActive) return;
                 var old = lastActive; lastActive = cell;
-                CellActivated?.Invoke(this, new GridCellActivatedEventArgs(primary, old, cell));
+                // The view is still moving its current cell: rows a handler changes (a tree collapsed) are shown after the move.
+                moving = true;
+                try { CellActivated?.Invoke(this, new GridCellActivatedEventArgs(primary, old, cell)); }
+                finally { moving = false; }
+                if (dirty) MarkDirty();
             };
             view.SelectionChanged += (s, e) => { if (!syncing && !activating) SelectionChanged?.Invoke(this, new GridEventArgs(primary)); };
             view.CellClick += (s, e) => { var c = CellAt(e.RowIndex, e.ColumnIndex); if (c != null) RunEditor(c); };
@@ -431,7 +442,7 @@ namespace DevComponents.DotNetBar.SuperGrid
         /// <summary>Brings the DataGridView in line with the model: columns, then the visible rows (children of expanded rows follow their parent).</summary>
         internal void Sync()
         {
-            if (!dirty || syncing) return;
+            if (!dirty || syncing || moving) return;
             syncing = true;
             try
             {
@@ -568,8 +579,17 @@ namespace DevComponents.DotNetBar.SuperGrid
 
         GridRow RowAt(int index) { return index >= 0 && index < view.Rows.Count ? view.Rows[index].Tag as GridRow : null; }
         GridCell CellAt(int row, int column) { var r = RowAt(row); return r == null || column < 0 || column >= r.Cells.Count ? null : r.Cells[column]; }
-        internal GridRow CurrentGridRow() { Sync(); return view.CurrentCell == null ? null : RowAt(view.CurrentCell.RowIndex); }
-        internal GridCell CurrentGridCell() { if (!syncing) Sync(); return view.CurrentCell == null ? null : CellAt(view.CurrentCell.RowIndex, view.CurrentCell.ColumnIndex); }
+        internal GridRow CurrentGridRow() { Sync(); return KeptActive()?.GridRow ?? (view.CurrentCell == null ? null : RowAt(view.CurrentCell.RowIndex)); }
+        internal GridCell CurrentGridCell() { if (!syncing) Sync(); return KeptActive() ?? (view.CurrentCell == null ? null : CellAt(view.CurrentCell.RowIndex, view.CurrentCell.ColumnIndex)); }
+        /// <summary>The cell last activated, while its row is in the grid: it stays active when a collapse hides its row or the view moves its own current cell.</summary>
+        GridCell KeptActive()
+        {
+            var r = lastActive?.GridRow;
+            if (r == null || r.IsDeleted) return null;
+            GridElement e = r;
+            for (; e.Parent != null; e = e.Parent) if (!((GridContainer)e.Parent).Rows.Contains(e)) return null;
+            return e == primary ? lastActive : null;
+        }
         internal IEnumerable<GridRow> SelectedGridRows()
         {
             if (!syncing) Sync();

@@ -46,6 +46,40 @@ Public Class TreeGridView
         End Set
     End Property
 
+    ' Mono's DataGridView binds again when its window is made or its binding context set: it clears the selection and
+    ' selects its first row (.NET keeps the selection). A selection changed on the way is reported once, at the end.
+    ' Its disposal clears the selection too, which .NET does not report.
+    Private _rebinding As Boolean
+
+    Protected Overrides Sub Dispose(disposing As Boolean)
+        _rebinding = True
+        MyBase.Dispose(disposing)
+    End Sub
+
+    Protected Overrides Sub OnHandleCreated(e As EventArgs)
+        Rebind(Sub() MyBase.OnHandleCreated(e))
+    End Sub
+
+    Protected Overrides Sub OnBindingContextChanged(e As EventArgs)
+        Rebind(Sub() MyBase.OnBindingContextChanged(e))
+    End Sub
+
+    Protected Overrides Sub OnSelectionChanged(e As EventArgs)
+        If Not _rebinding Then MyBase.OnSelectionChanged(e)
+    End Sub
+
+    Private Sub Rebind(rebinding As Action)
+        If _rebinding Then rebinding() : Return
+        Dim before As String = String.Join(",", SelectedRows.Cast(Of DataGridViewRow)().Select(Function(r) r.Index))
+        _rebinding = True
+        Try
+            rebinding()
+        Finally
+            _rebinding = False
+        End Try
+        If String.Join(",", SelectedRows.Cast(Of DataGridViewRow)().Select(Function(r) r.Index)) <> before Then MyBase.OnSelectionChanged(EventArgs.Empty)
+    End Sub
+
     Public Sub CollapseAll()
         For Each n As TreeGridNode In _nodes
             n.Collapse()

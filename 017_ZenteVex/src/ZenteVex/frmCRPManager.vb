@@ -1224,7 +1224,7 @@ Partial Public Class frmCRPManager
         If indirizzo.Text.ToUpper = CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl).ToUpper Then
             indirizzo.BackColor = System.Drawing.Color.White
             AppForms.AppContext.MainFormContainer.frmMDI.MyFileSystemWatcher().EnableRaisingEvents = False
-            AppForms.AppContext.MainFormContainer.frmMDI.MyFileSystemWatcher().Path = indirizzo.Text.ToUpper
+            AppForms.AppContext.MainFormContainer.frmMDI.MyFileSystemWatcher().Path = CalneZa.ProcessAndWindowModule.LocalProgramPath(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl))
             AppForms.AppContext.MainFormContainer.frmMDI.MyFileSystemWatcher().EnableRaisingEvents = True
             Return True
         Else

@@ -60,7 +60,7 @@ Partial Public Class frmReceive
             ' The watcher is switched off while its Path changes and back on afterwards, so events
             ' resume only for the new folder.
             frmMDI.MyFileSystemWatcher.EnableRaisingEvents = False
-            frmMDI.MyFileSystemWatcher.Path = indirizzo.Text.ToUpper
+            frmMDI.MyFileSystemWatcher.Path = CalneZa.ProcessAndWindowModule.LocalProgramPath(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl))
             frmMDI.MyFileSystemWatcher.EnableRaisingEvents = True
             myReturnValue = True
         Else

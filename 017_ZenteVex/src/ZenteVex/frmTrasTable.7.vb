@@ -241,6 +241,8 @@ Partial Public Class frmTrasTable
         End If
 
         ListaDevice.Enabled = False
+        ' The file lists' handlers act only while enabled: Mono's disposal of the page clears the lists' selections.
+        ListaBin.Enabled = False : MainCalibrationList.Enabled = False : SetupCalibrationList.Enabled = False
         MyTimer.Enabled = False
 
         Dim listaDevicesIndex As Integer = 0

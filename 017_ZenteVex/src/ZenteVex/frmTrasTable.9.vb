@@ -363,7 +363,7 @@ Partial Public Class frmTrasTable
             indirizzo.BackColor = Color.White
             AppForms.AppContext.MainFormContainer.frmMDI.MyFileSystemWatcher().EnableRaisingEvents = False
 
-            AppForms.AppContext.MainFormContainer.frmMDI.MyFileSystemWatcher().Path = indirizzo.Text.ToUpper
+            AppForms.AppContext.MainFormContainer.frmMDI.MyFileSystemWatcher().Path = CalneZa.ProcessAndWindowModule.LocalProgramPath(CalneZa.MessageModule.MessageBoxHelper.GetTreePath(TreeDirectoryControl))
             AppForms.AppContext.MainFormContainer.frmMDI.MyFileSystemWatcher().EnableRaisingEvents = True
 
             Return True
