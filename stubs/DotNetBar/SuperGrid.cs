@@ -359,14 +359,7 @@ namespace DevComponents.DotNetBar.SuperGrid
             view.CurrentCellChanged += (s, e) =>
             {
                 if (syncing || view.Rebinding || view.CurrentCell == null) return;
-                var cell = CellAt(view.CurrentCell.RowIndex, view.CurrentCell.ColumnIndex);
-                if (cell == lastActive) return;
-                var old = lastActive; lastActive = cell;
-                // The view is still moving its current cell: rows a handler changes (a tree collapsed) are shown after the move.
-                moving = true;
-                try { CellActivated?.Invoke(this, new GridCellActivatedEventArgs(primary, old, cell)); }
-                finally { moving = false; }
-                if (dirty) MarkDirty();
+                Activated(CellAt(view.CurrentCell.RowIndex, view.CurrentCell.ColumnIndex));
             };
             view.SelectionChanged += (s, e) => { if (!syncing && !activating) SelectionChanged?.Invoke(this, new GridEventArgs(primary)); };
             view.CellClick += (s, e) => { var c = CellAt(e.RowIndex, e.ColumnIndex); if (c != null) RunEditor(c); };
@@ -605,6 +598,18 @@ namespace DevComponents.DotNetBar.SuperGrid
         internal void SelectRow(GridRow r, bool selected) { Sync(); if (r.ViewRow != null && r.ViewRow.DataGridView == view) r.ViewRow.Selected = selected; }
         internal void ClearSelection() { Sync(); view.ClearSelection(); }
         internal void ShowRow(GridRow r) { Sync(); if (r.ViewRow != null && r.ViewRow.DataGridView == view && r.ViewRow.Visible) try { view.FirstDisplayedScrollingRowIndex = r.ViewRow.Index; } catch (InvalidOperationException) { } }
+        /// <summary>cell is the active one (a click, a key or Activate); CellActivated is raised while the view may still be moving its
+        /// current cell, so rows a handler changes (a tree collapsed) are shown after the move.</summary>
+        void Activated(GridCell cell)
+        {
+            if (cell == null || cell == lastActive) return;
+            var old = lastActive; lastActive = cell;
+            moving = true;
+            try { CellActivated?.Invoke(this, new GridCellActivatedEventArgs(primary, old, cell)); }
+            finally { moving = false; }
+            if (dirty) MarkDirty();
+        }
+
         internal void Activate(GridRow r, int column)
         {
             Sync();
@@ -616,6 +621,7 @@ namespace DevComponents.DotNetBar.SuperGrid
             try
             {
                 if (c < view.Columns.Count && view.Columns[c].Visible) view.CurrentCell = r.ViewRow.Cells[c];
+                Activated(c < r.Cells.Count ? r.Cells[c] : null);
                 r.ViewRow.Selected = true;
             }
             finally { activating = false; }

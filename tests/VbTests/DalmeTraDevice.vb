@@ -62,13 +62,14 @@ Public Module DalmeTraDevice
 
     Private Sub AddRow(ByVal data As DataSet, ByVal table As String, ByVal ParamArray values As String())
         If Not data.Tables.Contains(table) Then data.Tables.Add(table)
-        Dim row As DataRow = data.Tables(table).NewRow()
+        ' The template's calibration table (its memory map's row) is the one filled.
+        Dim row As DataRow = If(table = "MemoryMap", data.Tables(table).Rows(0), data.Tables(table).NewRow())
         For Each value As String In values
             Dim parts As String() = value.Split("="c)
             If Not data.Tables(table).Columns.Contains(parts(0)) Then data.Tables(table).Columns.Add(parts(0), If(Boolean.TryParse(parts(1), Nothing), GetType(Boolean), If(Integer.TryParse(parts(1), Nothing), GetType(Integer), GetType(String))))
             row(parts(0)) = parts(1)
         Next
-        data.Tables(table).Rows.Add(row)
+        If row.RowState = DataRowState.Detached Then data.Tables(table).Rows.Add(row)
     End Sub
 
     ''' <summary>The calibration table of a window (0 unless given) after file is opened in it through the File open code.</summary>

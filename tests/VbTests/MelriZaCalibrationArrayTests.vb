@@ -30,10 +30,8 @@ Public Class MelriZaCalibrationArrayTests
         Directory.CreateDirectory("Templates")
         File.Copy(Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "Templates", "template.XML"), Path.Combine("Templates", "template.XML"))
         DalmeTraDevice.WriteCalibrationDevice()
-        ' Read in blocks of 128 bytes at most, as the display program's devices say.
         Dim data As New DataSet
         data.ReadXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"))
-        data.Tables("MemoryMap").Columns.Add("MaxDownloadBuffer", GetType(Integer), "128")
         For Each mapRow As DataRow In data.Tables("CalibrationMaps").Rows
             mapRow("ELFVarType") = 0
         Next

@@ -31,7 +31,6 @@ Public Class MelriZaCalibrationPageTests
         DalmeTraDevice.WriteCalibrationDevice()
         Dim data As New DataSet
         data.ReadXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"))
-        data.Tables("MemoryMap").Columns.Add("MaxDownloadBuffer", GetType(Integer), "128")
         For Each mapRow As DataRow In data.Tables("CalibrationMaps").Rows
             mapRow("ELFVarType") = 0
         Next

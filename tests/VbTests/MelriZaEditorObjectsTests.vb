@@ -23,22 +23,14 @@ Public Class MelriZaEditorObjectsTests
         DalmeTraDevice.WriteCalibrationDevice()
         Dim data As New DataSet
         data.ReadXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"))
-        data.Tables("Channels").Columns.Add("TabAdr", GetType(Integer))
-        data.Tables("Channels").Columns.Add("OffsetByte", GetType(Integer))
-        data.Tables("Channels").Columns.Add("Default", GetType(Long))
-        data.Tables("Channels").Columns.Add("CorrectionType", GetType(Integer))
         For Each channel As Object() In {New Object() {"RPM", 0, 0}, New Object() {"POT", 1, 1}}
             Dim row As DataRow = data.Tables("Channels").NewRow()
             row("FactoryName") = channel(0) : row("VarNameL1") = channel(0) : row("DescL1") = channel(0)
-            row("Type") = channel(1) : row("TabAdr") = channel(2) : row("OffsetByte") = channel(2) : row("NByte") = 1 : row("Default") = 0 : row("CorrectionType") = 0
+            row("Type") = channel(1) : row("TabAdr") = channel(2) : row("OffsetByte") = channel(2) : row("NByte") = 1
             row("MinGraph") = 0 : row("MaxGraph") = 255 : row("Unit") = "rpm" : row("Channel_ScalingID") = "IDENTITY"
             row("Min") = 0 : row("Max") = 255 : row("Format") = "0" : row("Signed") = False
             data.Tables("Channels").Rows.Add(row)
         Next
-        ' Its calibration table with no learn addresses (the device list reads them), read in blocks of 128 bytes.
-        data.Tables("MemoryMap").Columns.Add("XA_EnableAddress", GetType(String), "''")
-        data.Tables("MemoryMap").Columns.Add("XA_LearnStartAddress", GetType(String), "''")
-        data.Tables("MemoryMap").Columns.Add("MaxDownloadBuffer", GetType(Integer), "128")
         data.WriteXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
         AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, Nothing, AppContext.AppContext.AlterDeviceMode, "TEST", False, False, False)
         MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}

@@ -183,15 +183,8 @@ Public Class MelriZaToolBarTests
         Dim templateFile As String = Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "Templates", "template.XML")
         Dim device As New DataSet()
         device.ReadXml(templateFile, XmlReadMode.ReadSchema)
-        Dim map As DataTable = device.Tables.Add("MemoryMap")
-        For Each column As String In {"Counter", "CalibrationType", "ToDeviceVia", "MaxShutDownTime", "FuelLearnValueSize", "mSecPauseAfterACK"}
-            map.Columns.Add(column, GetType(Integer))
-        Next
-        map.Columns.Add("LearnEnable", GetType(Boolean))
-        For Each column As String In {"XA_EnableAddress", "XA_DefaultStatusAddress", "XA_LearnStartAddress", "XA_FlashStartAddress"}
-            map.Columns.Add(column, GetType(String))
-        Next
-        map.Rows.Add(1, 1, 0, 0, 0, 0, True, "*0", "", "", "")
+        device.Tables("MemoryMap").Rows(0)("LearnEnable") = True
+        device.Tables("MemoryMap").Rows(0)("XA_EnableAddress") = "*0"
         Directory.CreateDirectory(Path.Combine("DEVICE", "ENGINE.DEV"))
         device.WriteXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
         AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, Nothing, AppContext.AppContext.AlterDeviceMode, "TEST", False, False, False)
