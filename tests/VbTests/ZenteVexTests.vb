@@ -189,4 +189,126 @@ Public Class ZenteVexTests
         End Try
     End Sub
 
+    ' A device made by the device manager (/CREATE: the template's main calibration area, TAB, 256 bytes at
+    ' 0x1000), with its main descriptor added, as the device editor adds it; the device list made again.
+    Private Sub CreateDevice()
+        ' The device manager runs from the data folder's Bin (a link, taken away again: the main menu's tests find no tool there).
+        Process.Start("ln", "-s """ & BinDir & """ """ & Path.Combine(start.DataDir, "Bin") & """").WaitForExit()
+        Dim info As New ProcessStartInfo("mono", """" & Path.Combine(BinDir, "IxdeLio.exe") & """ /CREATE ENGINE 5") With {.WorkingDirectory = start.DataDir, .UseShellExecute = False}
+        info.EnvironmentVariables("MONO_IOMAP") = "all"
+        Using p As Process = Process.Start(info)
+            p.WaitForExit()
+        End Using
+        Process.Start("rm", """" & Path.Combine(start.DataDir, "Bin") & """").WaitForExit()
+        Dim device As New DataSet()
+        device.ReadXml(Path.Combine(start.DataDir, "DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlReadMode.ReadSchema)
+        device.Tables("CalibrationTypes").Rows.Add("MAIN", 1, "0x1000")
+        device.WriteXml(Path.Combine(start.DataDir, "DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
+        File.Delete(Path.Combine(start.DataDir, "DEVICE", "Device.DLIX"))
+        File.Delete(Path.Combine(start.DataDir, "DEVICE", "Devices.xml"))
+    End Sub
+
+    ' The programmer started in this process as its start makes it (its window, the device list, the line to the
+    ' ECU stand-in), once; then the page of the menu key opened and the folder typed in its address box and Enter.
+    Private Shared programmerStarted As Boolean
+    Private Shared Function OpenPage(Of T As Control)(ByVal key As String, ByVal folder As String) As T
+        If Not programmerStarted Then
+            programmerStarted = True
+            PriteVia.StartupModule.ServerNodes = TalvaLor.EvneZa.GetIps(False)
+            PriteVia.StartupModule.RemoteDeviceManagementStarter = New RemoteDeviceManagementStartStop.RemoteDeviceManagementStartStopClass()
+            PriteVia.StartupModule.RemoteDeviceManagementStarter.InitRemoting(PriteVia.StartupModule.RemoteDeviceManager)
+            PriteVia.StartupModule.SharedData = New DorroLio.EvmeLor
+            ApplicationContext.ConfigLocations.Protocollo = New List(Of String) From {"CAN", "K-LINE", "ETHERNET"}
+            PriteVia.StartupModule.RunStartup()
+            ApplicationContext.ConfigLocations.ProgramManager = New TalvaLor.Programming(MessageTexts.DialogTexts.AppMenuFile, MessageTexts.DialogTexts.CommonMenuFile, PriteVia.StartupModule.LanguageCode, PriteVia.StartupModule.ServerNodes.Item(0).ECTCommObj, PriteVia.StartupModule.SharedData, PriteVia.StartupModule.RemoteDeviceManager)
+            PriteVia.StartupModule.ApplyEnabledState()
+        End If
+        App.MenuNavigation.MenuNavigator.HandleMenuCommand(key)
+        Application.DoEvents()
+        Dim page As T = CType(AppForms.AppContext.MainFormContainer.frmMDI.MainPanel.Controls(0), T)
+        Dim address As ComboBox = CType(page.GetType().GetField("_indirizzo", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(page), ComboBox)
+        address.Text = folder
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(address, {New KeyEventArgs(Keys.Enter)})
+        Application.DoEvents()
+        Return page
+    End Function
+
+    ' The ECU stand-in's memory (its image file in the temp folder): count bytes read at address, or bytes written there.
+    Private Shared Function EcuMemory(ByVal address As Long, ByVal count As Integer, Optional ByVal bytes() As Byte = Nothing) As Byte()
+        Using image As New FileStream(Path.Combine(Path.GetTempPath(), "EcbClientDLL-ecu.img"), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
+            image.Seek(address, SeekOrigin.Begin)
+            If bytes IsNot Nothing Then image.Write(bytes, 0, bytes.Length) : Return bytes
+            Dim read(count - 1) As Byte
+            image.Read(read, 0, count)
+            Return read
+        End Using
+    End Function
+
+    ' Runs a page's command, answering the windows it opens as the user does: the map's name (input boxes) with name,
+    ' the save window with the file saved, any question (the profile's, such as a header's update) with No.
+    Private Shared Sub Answered(ByVal command As Action, ByVal name As String, ByVal saved As String)
+        Dim answer As New Timer With {.Interval = 200}
+        AddHandler answer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                        Dim parts As New List(Of Control) From {f}
+                                        For i As Integer = 0 To Integer.MaxValue
+                                            If i >= parts.Count Then Exit For
+                                            parts.AddRange(parts(i).Controls.Cast(Of Control)())
+                                        Next
+                                        Dim save As Button = parts.OfType(Of Button)().FirstOrDefault(Function(b) b.Text.Replace("&", "") = "Save")
+                                        If f.GetType().Name = "frmCustomInputBox" Then
+                                            Dim box As Object = f
+                                            box.Testo.Text = name
+                                            box._comandi_0.PerformClick()
+                                        ElseIf save IsNot Nothing Then
+                                            parts.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = saved
+                                            save.PerformClick()
+                                        ElseIf f.Modal Then
+                                            f.Close()
+                                        End If
+                                    Next
+                                End Sub
+        answer.Start()
+        Try
+            command()
+        Finally
+            answer.Dispose()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Behind the key (the rights set here): a main map of the test's own, chosen in a folder under the data folder on
+    ''' the send page, is sent to a device made by /CREATE, into the ECU stand-in's memory, under a name; the receive
+    ''' page, given that name, reads it back into a .TAB that holds it.
+    ''' </summary>
+    <Fact>
+    Public Sub PagesSendAMainMapAndReceiveItBackBehindTheKey()
+        CreateDevice()
+        ' The ECU's static table at &H4000 (its start at address 0), as the programmer reads it first; its entry 133, the
+        ' calibration's flag word that the programmer looks up when the device names none, before the table (&HF00).
+        EcuMemory(0, 4, {0, 0, &H40, 0})
+        EcuMemory(&H4000 + 133 * 6, 6, {0, 0, &HF, 0, 2, 0})
+        Dim map() As Byte = Guid.NewGuid().ToByteArray().Concat(Enumerable.Range(0, 240).Select(Function(i) CByte(255 - i))).ToArray()
+        Directory.CreateDirectory(Path.Combine(start.DataDir, "MAPS"))
+        ' The map as a text .TAB (its values, 16 a line), the file the page lists for a main map.
+        File.WriteAllText(Path.Combine(start.DataDir, "MAPS", "MAP.TAB"), String.Concat(Enumerable.Range(0, 16).Select(Function(l) String.Join(" ", map.Skip(l * 16).Take(16)) & vbCrLf)))
+
+        Dim send As ZenteVex.frmTrasTable = OpenPage(Of ZenteVex.frmTrasTable)("transmitmainmapmenu", "MAPS")
+        Assert.Equal("MAP.TAB", CStr(send.MainCalibrationList.Rows(0).Cells(1).Value))
+        Assert.False(send.SendMainCalibration.Enabled)
+        DongleStartup.CommandFlags.CanSendCalibration = True
+        DongleStartup.CommandFlags.TableCmdAllowed = True
+        send.MainCalibrationList.ClearSelection()
+        send.MainCalibrationList.Rows(0).Selected = True
+        Assert.True(send.SendMainCalibration.Enabled)
+        Answered(Sub() send.SendMainCalibration.PerformClick(), "MAP1", "")
+        Assert.Equal(map, EcuMemory(&H1000, 256))
+
+        Dim receive As ZenteVex.frmReceive = OpenPage(Of ZenteVex.frmReceive)("receivemainmapmenu", "MAPS")
+        DongleStartup.CommandFlags.EnableReceiveMainCalib = True
+        Dim saved As String = Path.Combine(start.DataDir, "MAPS", "BACK.TAB")
+        Answered(Sub() receive.ReceiveCommand.PerformClick(), "MAP1", saved)
+        Assert.Equal(map, File.ReadAllBytes(saved))
+    End Sub
+
 End Class
