@@ -1086,7 +1086,7 @@ DLVShared;
                     {
                         for (int i = 0; i < calibrationItem.DescriptorItem.Bp1Count; ++i)
                         {
-                            zValuesXY[Eak++] = (float)ValDouble[i + 1, j + 1];
+                            zValuesXY[Eak++] = (float)ValDouble[j + 1, i + 1];
                         }
                     }
 
@@ -1169,7 +1169,9 @@ DLVShared;
                 case 73:
                 case 75:
 
-                    ResizeMatrix<double>(ref ValDouble, yValues.Length + 1, xValues.Length + 1);
+                    // SetIngMatrixOfCalibrationArray keeps the values with ReDim Preserve, which
+                    // needs the map's first dimension, Bp2Count + 2 rows.
+                    ResizeMatrix<double>(ref ValDouble, yValues.Length + 2, xValues.Length + 1);
                     ResizeMatrix<long>(ref ValLong, yValues.Length + 1, xValues.Length + 1);
 
                     for (int i = 0; i < calibrationItem.DescriptorItem.Bp1Count; ++i)
@@ -1191,7 +1193,7 @@ DLVShared;
                     {
                         for (int i = 0; i < calibrationItem.DescriptorItem.Bp1Count; ++i)
                         {
-                            ValDouble[i + 1, j + 1] = zValuesXY[Eak++];
+                            ValDouble[j + 1, i + 1] = zValuesXY[Eak++];
                         }
                     }
 

@@ -659,18 +659,18 @@ namespace Asap3ClassLibrary
 
                         if (length == (calibrationvariable3.DescriptorItem.Bp1Count + calibrationvariable3.DescriptorItem.Bp2Count + 3 + (calibrationvariable3.DescriptorItem.Bp1Count * calibrationvariable3.DescriptorItem.Bp2Count)) && HasBytes(data, indice_mapnumber_set, length * 4))
                         {
-                            // X has Bp2Count points and Y has Bp1Count, matching the Y-then-X
-                            // order of the wire data under its own naming.
-                            X_Vector_Set = new float[calibrationvariable3.DescriptorItem.Bp2Count];
-                            for (int loopb = 0; loopb < X_Vector_Set.Length; loopb++)
-                            {
-                                Array.Reverse(data, indice_mapnumber_set, 4); X_Vector_Set[loopb] = BitConverter.ToSingle(data, indice_mapnumber_set); indice_mapnumber_set += 4;// questo è il riferimento Y
-                            }
-
-                            Y_Vector_Set = new float[calibrationvariable3.DescriptorItem.Bp1Count];
+                            // Y has Bp2Count points and comes first, X has Bp1Count, as
+                            // GET_LOOK_UP_TABLE sends them.
+                            Y_Vector_Set = new float[calibrationvariable3.DescriptorItem.Bp2Count];
                             for (int loopb = 0; loopb < Y_Vector_Set.Length; loopb++)
                             {
-                                Array.Reverse(data, indice_mapnumber_set, 4); Y_Vector_Set[loopb] = BitConverter.ToSingle(data, indice_mapnumber_set); indice_mapnumber_set += 4;// questo è il riferimento X
+                                Array.Reverse(data, indice_mapnumber_set, 4); Y_Vector_Set[loopb] = BitConverter.ToSingle(data, indice_mapnumber_set); indice_mapnumber_set += 4;// questo è il riferimento Y
+                            }
+
+                            X_Vector_Set = new float[calibrationvariable3.DescriptorItem.Bp1Count];
+                            for (int loopb = 0; loopb < X_Vector_Set.Length; loopb++)
+                            {
+                                Array.Reverse(data, indice_mapnumber_set, 4); X_Vector_Set[loopb] = BitConverter.ToSingle(data, indice_mapnumber_set); indice_mapnumber_set += 4;// questo è il riferimento X
                             }
 
                             // Minimum, maximum and step are consumed to keep the offset aligned
@@ -681,11 +681,10 @@ namespace Asap3ClassLibrary
 
                             Z_Matrix_Set = new float[calibrationvariable3.DescriptorItem.Bp1Count * calibrationvariable3.DescriptorItem.Bp2Count];
                             int indice_z_maxtrix = 0;
-                            // Z is filled with the X count as the outer loop, while
-                            // GET_LOOK_UP_TABLE sends it with Y as the outer loop.
-                            for (int loopb = 0; loopb < X_Vector_Set.Length; loopb++)
+                            // Z row by row, Y as the outer loop, as GET_LOOK_UP_TABLE sends it.
+                            for (int loopb = 0; loopb < Y_Vector_Set.Length; loopb++)
                             {
-                                for (int loopc = 0; loopc < Y_Vector_Set.Length; loopc++)
+                                for (int loopc = 0; loopc < X_Vector_Set.Length; loopc++)
                                 {
                                     Array.Reverse(data, indice_mapnumber_set, 4);
                                     Z_Matrix_Set[indice_z_maxtrix++] = BitConverter.ToSingle(data, indice_mapnumber_set);

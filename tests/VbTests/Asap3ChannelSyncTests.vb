@@ -173,4 +173,84 @@ Public Class Asap3ChannelSyncTests
             Asap3ChannelSync.AsapDataSync.StopCommunication()
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Behind the key, with the profile's calibration over ASAP3 on (its settings box stays hidden): a client selects
+    ''' the device's map, reads its table through the look-up table telegrams from the ECU stand-in, and writes it back
+    ''' with one value changed, which lands in the ECU's memory.
+    ''' </summary>
+    <Fact>
+    Public Sub TcpClientReadsAMapTableAndWritesOneValueBack()
+        Dim ecu As SyneBex = DeviceSession.AppContext.CommChannels(0).ECTCommObj
+        DeviceSession.AppContext.SharedData.Salva_Settaggi(DeviceSession.AppContext.RemoteInterface, AppGlobals.IDDeviceToAlter, AppGlobals.CodiceFlussoVB, "ASAP3", "CalibrationEnabled", "1", False, False)
+        AppGlobals.LoadSettings()
+        Assert.Equal(1, GlobalVariables.CalibrationEnabled)
+        ' The calibration editor's test device: its main table at &H1000, a 2 x 3 map M1 of bytes at &H1002 (its 3 and 2
+        ' breakpoints, then its values).
+        Dim oldDir As String = Environment.CurrentDirectory
+        Environment.CurrentDirectory = _data
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "Templates", "template.XML"), Path.Combine("Templates", "template.XML"))
+        DalmeTraDevice.WriteCalibrationDevice()
+        Environment.CurrentDirectory = oldDir
+        ' What StartSession does behind the key: the device list read, the device chosen, its calibrations enabled and loaded.
+        Dim ds As New DataSet, readError, backUpChanged As Boolean
+        DeviceSession.AppContext.SharedData.LoadDeviceList(Nothing, Nothing, AppGlobals.IDDeviceToAlter, "TEST", False, False, False)
+        Assert.True(DeviceSession.AppContext.SharedData.MyReadXML_device_MACRO(Nothing, DeviceSession.AppContext.RemoteInterface, AppGlobals.IDDeviceToAlter, ds, DeviceSession.AppContext.SharedData.GetDevice_PathAndCompleteName(0), readError, 0, False, False, 0, 0, True, backUpChanged, False, False))
+        Dim table() As Byte = {0, 0, 10, 20, 30, 1, 2, 11, 12, 13, 21, 22, 23, 0, 0, 0}
+        ecu.WriteCAN_numero_versioni(Dev, 0UL, &H4000UL, 4, False)
+        ecu.SCO_WriteCAN_ArrayBytes_Versioni(Dev, &H1000UL, table, 0, table.Length)
+        Dim devices As DataRow = DeviceSession.AppContext.SharedData.DevicesDataSet.Tables("Devices").Rows(0)
+        Asap3ChannelSync.AsapDataSync.SelectDevice(CStr(devices("DeviceName")), CStr(devices("Description")))
+        For i As Integer = 1 To Asap3ChannelSync.AsapDataSync.Device.Calibration.Length - 1
+            Asap3ChannelSync.AsapDataSync.Device.Calibration(i) = New Asap3Calibration()
+            Asap3ChannelSync.AsapDataSync.EnableCalibration(ds, i)
+        Next
+        Assert.True(Asap3ChannelSync.AsapDataSync.Device.Calibration(1).Enabled)
+        DeviceSession.AppContext.blockLayout = True
+        Assert.True(Asap3ChannelSync.AsapDataSync.EnsureDeviceLoaded(Nothing))
+        DeviceSession.AppContext.GridHostPanel = New Panel With {.Width = 800, .Height = 600}
+        Asap3ChannelSync.AsapDataSync.BuildLayout()
+        Asap3ChannelSync.AsapDataSync.CreateSessionData()
+        Asap3ChannelSync.AsapDataSync.CheckIntervalTicks = 600000
+        Asap3ChannelSync.AsapDataSync.LastCheckTick = My.Computer.Clock.TickCount
+        Dim free As New TcpListener(IPAddress.Loopback, 0)
+        free.Start()
+        AppGlobals.TCPPort = CType(free.LocalEndpoint, IPEndPoint).Port
+        free.Stop()
+        Asap3Shared.ASAP3CommunicationMode = Asap3Shared.transport.TCPIP
+        Asap3ChannelSync.AsapDataSync.StartListening()
+        Authorization.AuthorizationCheck.AccessLevel = True
+        Try
+            Using client As New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp) With {.ReceiveTimeout = 5000}
+                For i As Integer = 1 To 50
+                    Try
+                        client.Connect(IPAddress.Loopback, AppGlobals.TCPPort)
+                        Exit For
+                    Catch ex As SocketException
+                        Threading.Thread.Sleep(100)
+                    End Try
+                Next
+                Exchange(client, Asap3Shared.INIT_COMMAND)
+                Exchange(client, Asap3Shared.IDENTIFY_COMAMND, Word(0), Text("AUSY"))
+                Dim lun As Byte() = Exchange(client, Asap3Shared.SELECT_DESCRIPTION_FILE_AND_BINARY_FILE_COMMAND, Text("ENGINE.A2L"), Text("ENGINE.HEX"), Word(0)).Skip(6).Take(2).ToArray()
+                Dim selected() As Byte = Exchange(client, Asap3Shared.SELECT_LOOK_UP_TABLE, lun, Text("M1"))
+                Dim map() As Byte = selected.Skip(6).Take(2).ToArray()
+                Dim got() As Byte = Exchange(client, Asap3Shared.GET_LOOK_UP_TABLE, map)
+                Dim n As Integer = got(6) * 256 + got(7)
+                Dim values() As Single = Enumerable.Range(0, n).Select(Function(i) FloatAt(got, 8 + 4 * i)).ToArray()
+                ' The Y breakpoints, the X breakpoints, minimum, maximum, increment, then the values row by row.
+                Assert.Equal(New Single() {1, 2, 10, 20, 30, 0, 255, 1, 11, 12, 13, 21, 22, 23}, values)
+                values(12) = 42
+                Dim put() As Byte = Exchange(client, Asap3Shared.PUT_LOOK_UP_TABLE, map, Word(n), values.SelectMany(Function(v) BitConverter.GetBytes(v).Reverse()).ToArray())
+                Assert.Equal(0, put(4) * 256 + put(5))
+                Dim read() As Byte = Nothing
+                ecu.SCO_ReadCAN_ArrayBytes_Versioni(True, Dev, &H1002UL, read, 11)
+                Assert.Equal(New Byte() {10, 20, 30, 1, 2, 11, 12, 13, 21, 42, 23}, read.Skip(1).ToArray())
+            End Using
+        Finally
+            ecu.WriteCAN_numero_versioni(Dev, 0UL, 0UL, 4, False)
+            Authorization.AuthorizationCheck.AccessLevel = False
+            Asap3ChannelSync.AsapDataSync.StopCommunication()
+        End Try
+    End Sub
 End Class
