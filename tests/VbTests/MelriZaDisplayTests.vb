@@ -77,12 +77,10 @@ Public Class MelriZaDisplayTests
         Next
     End Sub
 
-    ' A device made from the shipped template, as the device manager makes it, its channels keyed
-    ' by their static table index (TabAdr), as the device editor numbers them and the pages find them.
+    ' A device made from the shipped template, as the device manager makes it.
     Friend Shared Sub WriteTemplateDevice()
         Dim device As New DataSet
         device.ReadXml(Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "Templates", "template.XML"))
-        If Not device.Tables("Channels").Columns.Contains("TabAdr") Then device.Tables("Channels").Columns.Add("TabAdr", GetType(Integer))
         Directory.CreateDirectory(Path.Combine("DEVICE", "ENGINE.DEV"))
         device.WriteXml(Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
     End Sub
