@@ -3937,7 +3937,10 @@ RipristinoRichiestaPWFrommodifiche: 'routine per ripristinare la rich. pwd dopo 
         End Get
         Set(ByVal Value As Boolean)
             If Me.MyRemotableInterface IsNot Nothing Then
-                Me.MyRemotableInterface.SkipCommunicationCheck = Value
+                Try
+                    Me.MyRemotableInterface.SkipCommunicationCheck = Value
+                Catch ex As System.Runtime.Remoting.RemotingException
+                End Try
             End If
         End Set
     End Property

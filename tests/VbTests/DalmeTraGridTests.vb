@@ -214,21 +214,47 @@ Public Class DalmeTraGridTests
         Assert.Equal(1, AppState.CalibrationGlobals.Calibrations(0).finestra_confronto)
         Dim main As CalibrationEditorUi.MainForm = AppForms.AppRoot.MainForms.MainWindow
         Assert.True(main.Compare2.Available)
-        main.Compare2.PerformClick()
-        Dim menu As DevComponents.DotNetBar.RadialMenuContainer = CType(GetType(CalibrationEditorUi.MainForm).GetField("radialContextMenu", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(main), DevComponents.DotNetBar.RadialMenuContainer)
-        CType(menu.SubItems.First(Function(item) CInt(item.Tag) = ComparisonModes.COMPARE_TS_BB), DevComponents.DotNetBar.ButtonItem).PerformClick()
-        menu.Expanded = False
-        Application.DoEvents()
-        SelectMap(0)
-        SelectMap(1)
-        For Each index As Integer In {0, 1}
-            Dim grid As DataGridView = DalmeTraStart.Part(Of DataGridView)(AppState.CalibrationGlobals.CalibrationMenus(index), "Grid_New")
-            Dim marked = From row As DataGridViewRow In grid.Rows From cell As DataGridViewCell In row.Cells
-                         Where cell.Style.BackColor = Calibration.Comparison.ComparisonHelpers.GetDifferenceColor(1 - index) Select cell.RowIndex & "," & cell.ColumnIndex
-            ' The second value of the map's second row, 12 here and 20 there.
-            Assert.Equal({"2,2"}, marked.ToArray())
+        ' Byte by byte, then Off (the menu's first entry): no cell marked; then byte by byte again.
+        For Each mode As Integer In {ComparisonModes.COMPARE_TS_BB, ComparisonModes.COMPARE_OFF, ComparisonModes.COMPARE_TS_BB}
+            main.Compare2.PerformClick()
+            Dim menu As DevComponents.DotNetBar.RadialMenuContainer = CType(GetType(CalibrationEditorUi.MainForm).GetField("radialContextMenu", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(main), DevComponents.DotNetBar.RadialMenuContainer)
+            CType(menu.SubItems.First(Function(item) CInt(item.Tag) = mode), DevComponents.DotNetBar.ButtonItem).PerformClick()
+            menu.Expanded = False
+            Application.DoEvents()
+            SelectMap(0)
+            SelectMap(1)
+            For Each index As Integer In {0, 1}
+                Dim grid As DataGridView = DalmeTraStart.Part(Of DataGridView)(AppState.CalibrationGlobals.CalibrationMenus(index), "Grid_New")
+                Dim marked = From row As DataGridViewRow In grid.Rows From cell As DataGridViewCell In row.Cells
+                             Where cell.Style.BackColor = Calibration.Comparison.ComparisonHelpers.GetDifferenceColor(1 - index) Select cell.RowIndex & "," & cell.ColumnIndex
+                ' The second value of the map's second row, 12 here and 20 there.
+                Assert.Equal(If(mode = ComparisonModes.COMPARE_OFF, {}, {"2,2"}), marked.ToArray())
+            Next
         Next
     End Sub
+
+    <Fact>
+    Public Sub ApplyWithNoDeviceServerAnsweringKeepsTheEditorAndTheValues()
+        DalmeTraDevice.UseCalibrationDevice()
+        OpenMap(0)
+        ' The editor as its start leaves it when started alone: its link to the main menu's device server, which is not there.
+        Dim link As RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface = Nothing
+        Call New RemoteDeviceManagementStartStop.RemoteDeviceManagementStartStopClass().InitRemoting(link)
+        link = CType(Activator.GetObject(GetType(RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface), "ipc://EFIECTIPCPortEnded/EFIECTXMLServer"), RemoteDeviceManagementInterface.IRemoteDeviceManagementInterface)
+        Dim editor As TalvaLor.CalibrationModifier = CalibrationEditor.ApplicationModule.CalibrationEditor
+        CalibrationEditor.ApplicationModule.CalibrationEditor = New TalvaLor.CalibrationModifier(link, AppWindowState.CalibrationProgressMonitor.EditorWindowName, 1)
+        Try
+            DalmeTraStart.Part(Of DataGridView)(window, "Grid_New").CurrentCell = DalmeTraStart.Part(Of DataGridView)(window, "Grid_New").Rows(1).Cells(1)
+            Click("BUTTON01")
+            Assert.Equal({}, DalmeTraDevice.Answered(Sub() Click("BUTTON08")))
+            ' Applied: the cancel button puts back nothing.
+            Click("BUTTON09")
+            Assert.Equal(New Byte() {9, 9, 10, 11, 12, 13}, Values())
+        Finally
+            CalibrationEditor.ApplicationModule.CalibrationEditor = editor
+        End Try
+    End Sub
+
     <Fact>
     Public Sub CompareWithAReferenceFileMarksTheDifferingCells()
         DalmeTraDevice.UseCalibrationDevice()

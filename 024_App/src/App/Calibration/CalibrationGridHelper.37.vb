@@ -19,8 +19,9 @@ Partial Module CalibrationGridHelper
 
     Public Function AreCellValuesEqual(ByVal ind_form As Integer, ByVal i_curva1 As Integer, ByVal dataRow As Integer, ByVal dataCol As Integer) As Boolean
 
-        ' Only memberValue and memberPhysical are handled; for any other compare mode the function
-        ' returns False.
+        ' Only memberValue and memberPhysical are handled; with the compare off every cell counts as
+        ' equal, for any other compare mode the function returns False.
+        If CalibrationGlobals.Calibrations(ind_form).memberCompareMode = ComparisonModes.COMPARE_OFF Then Return True
         If CalibrationGlobals.Calibrations(ind_form).memberCompareMode = ECTClassFORM.MemberCompareEnum.memberValue Then
 
             Return ApplicationModule.ContentArray.Vettore_visualizzato(ind_form, dataRow, dataCol) = ApplicationModule.ContentArray.Vettore_visualizzato(i_curva1, dataRow, dataCol)
