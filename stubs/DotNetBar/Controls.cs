@@ -207,7 +207,8 @@ namespace DevComponents.DotNetBar
             building = true;
             try
             {
-                Header.Items.Clear();
+                // Removed one by one: after Mono's Clear a box put back keeps no window in the strip.
+                while (Header.Items.Count > 0) Header.Items.RemoveAt(0);
                 SubItemsCollection.Fill(Header.Items, HostItems);
                 AddHeaderButtons();
                 foreach (var t in TabItems)

@@ -218,7 +218,9 @@ namespace DevComponents.DotNetBar
         public TextBoxItem() : base() { Box.TextChanged += (s, e) => TextChanged?.Invoke(this, e); Box.KeyDown += (s, e) => KeyDown?.Invoke(this, e); }
         public TextBoxItem(string name) : this() { Name = name; }
         public TextBoxItem(string name, string text) : this() { Name = name; Text = text; }
-        internal override ToolStripItem CreateToolItem() { return new ToolStripTextBox(); }
+        internal override ToolStripItem CreateToolItem() { return new WidthKeepingTextBox(); }
+        /// <summary>Keeps its width in the strip: Mono lays a text box out at its text's width.</summary>
+        sealed class WidthKeepingTextBox : ToolStripTextBox { public override Size GetPreferredSize(Size constrainingSize) { return new Size(Width, base.GetPreferredSize(constrainingSize).Height); } }
         ToolStripTextBox Box { get { return (ToolStripTextBox)ToolItem; } }
         public TextBox TextBox { get { return Box.TextBox; } }
         public int TextBoxWidth { get { return Box.Width; } set { Box.AutoSize = false; Box.Width = value; } }

@@ -356,6 +356,8 @@ namespace DevComponents.DotNetBar.SuperGrid
             view.HandleCreated += (s, e) => Sync();
             view.CellValueChanged += OnViewValueChanged;
             view.CurrentCellDirtyStateChanged += (s, e) => { if (view.IsCurrentCellDirty && view.CurrentCell is DataGridViewCheckBoxCell) view.CommitEdit(DataGridViewDataErrorContexts.Commit); };
+            // Mono's check box toggles on click without marking the cell dirty: the click ends the edit, taking the tick in.
+            view.CellContentClick += (s, e) => { if (view.CurrentCell is DataGridViewCheckBoxCell) view.EndEdit(); };
             view.CurrentCellChanged += (s, e) =>
             {
                 if (syncing || view.Rebinding || view.CurrentCell == null) return;

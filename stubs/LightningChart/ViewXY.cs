@@ -34,7 +34,7 @@ namespace Arction.WinForms.Charting.Views.ViewXY
             owner.Changed();
         }
 
-        protected override void RemoveItem(int index) { base.RemoveItem(index); owner.Changed(); }
+        protected override void RemoveItem(int index) { base.RemoveItem(index); if (this == (object)owner.YAxes) owner.YAxisRemoved(index); owner.Changed(); }
         protected override void ClearItems() { base.ClearItems(); owner.Changed(); }
     }
 
@@ -183,6 +183,14 @@ namespace Arction.WinForms.Charting.Views.ViewXY
         }
 
         internal void Changed() { if (Chart != null) Chart.ItemChanged(); }
+
+        /// <summary>The items on the Y axes after a removed one keep their axis: their indexes move down by one.</summary>
+        internal void YAxisRemoved(int index)
+        {
+            foreach (IEnumerable<SeriesBaseXY> list in new IEnumerable<SeriesBaseXY>[] { PointLineSeries, FreeformPointLineSeries, AreaSeries, Bands, ConstantLines, SampleDataSeries })
+                foreach (SeriesBaseXY s in list) if (s.AssignYAxisIndex > index) s.AssignYAxisIndex--;
+            foreach (AnnotationXY a in Annotations) if (a.AssignYAxisIndex > index) a.AssignYAxisIndex--;
+        }
 
         public List<AxisY> GetYAxesInSegment(int segmentIndex)
         {

@@ -62,7 +62,7 @@ public class OscilloscopeTests : IDisposable
     }
 
     /// <summary>
-    /// Channels SPEED and LOAD (2 bytes, gain 0.5) may be acquired; the XA_ variables are the
+    /// Channels SPEED, LOAD and TPS (2 bytes, gain 0.5) may be acquired; the XA_ variables are the
     /// oscilloscope's controls in the ECU (4 bytes each from 0x3100). Without TabOscilloscope the
     /// device has no oscilloscope.
     /// </summary>
@@ -87,6 +87,7 @@ public class OscilloscopeTests : IDisposable
         }
         Channel("SPEED", 0x3000, 2, true);
         Channel("LOAD", 0x3002, 2, true);
+        Channel("TPS", 0x3004, 2, true);
         string[] controls = { "XA_StartStopAddress", "XA_TriggerChannelAddressAddress", "XA_TriggerChannelVariableTypeAddress", "XA_TriggerTypeAddress",
             "XA_TriggerChannelReferenceValueAddress", "XA_PediodAddress", "XA_PediodMultplierAddress", "XA_ChannelCountAddress", "XA_ChannelAddressListAddress",
             "XA_DataBufferPercentageAddress", "XA_AfterTriggerEventDataBufferPercentageAddress", "XA_RecordingStatusAddress", "XA_DataAddress",
@@ -119,7 +120,7 @@ public class OscilloscopeTests : IDisposable
         Assert.Equal(MsgBoxResult.Yes, ProjectLibrary.SelectDevice(owner, "OSC"));
         var scope = ProjectLibrary.MyOscilloscope;
         Assert.Equal(4, scope.MaximumChannelCount);
-        Assert.Equal(new[] { "SPEED", "LOAD" }, Array.ConvertAll(scope.OscilloscopeChannels, c => c.name));
+        Assert.Equal(new[] { "SPEED", "LOAD", "TPS" }, Array.ConvertAll(scope.OscilloscopeChannels, c => c.name));
 
         // As the main window's Start sends it: trigger on SPEED rising above 100 rpm, multiplier 2,
         // whole buffer, half of it after the trigger, then the channels to record.
@@ -152,8 +153,16 @@ public class OscilloscopeTests : IDisposable
     static T Field<T>(object owner, string name) =>
         (T)owner.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(owner);
 
+    /// <summary>A click on a channel's Attivo box as the grid's view takes it: the cell made current, its content clicked.</summary>
+    static void Tick(DevComponents.DotNetBar.SuperGrid.SuperGridControl channels, int row)
+    {
+        int column = ((DevComponents.DotNetBar.SuperGrid.GridRow)channels.PrimaryGrid.Rows[row])["EnabledChannel"].ColumnIndex;
+        channels.GridView.CurrentCell = channels.GridView[column, row];
+        typeof(DataGridView).GetMethod("OnCellContentClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(channels.GridView, new object[] { new DataGridViewCellEventArgs(column, row) });
+    }
+
     /// <summary>
-    /// Behind the permission key: the main window's Singola sends the set-up, the ECU (played by the
+    /// Behind the permission key: SPEED and LOAD ticked, the main window's Singola at once sends the set-up, the ECU (played by the
     /// test) records 4 slots of SPEED and LOAD, its circular buffer's first sample at slot 1, 10 µs
     /// apart; the record is read past ECT.ReadMemoryArea's rights check, built, shown as the chart's
     /// traces, and the history row's double click exports it as MDF, which 025 reads back. A second
@@ -172,12 +181,8 @@ public class OscilloscopeTests : IDisposable
             var scope = ProjectLibrary.MyOscilloscope;
             Assert.Equal("OSC", scope.DeviceBaseName);
             var channels = Field<DevComponents.DotNetBar.SuperGrid.SuperGridControl>(form, "channelEnablingGrid");
-            foreach (DevComponents.DotNetBar.SuperGrid.GridRow row in channels.PrimaryGrid.Rows)
-            {
-                if (Convert.ToBoolean(row["EnabledChannel"].Value)) continue;
-                row["EnabledChannel"].Value = true;
-                Call(form, "OnChannelGridCellValueChanged", channels, new DevComponents.DotNetBar.SuperGrid.GridCellValueChangedEventArgs(channels.PrimaryGrid, row["EnabledChannel"], false, true));
-            }
+            Tick(channels, 0);
+            Tick(channels, 1);
             Assert.Equal(new[] { "SPEED", "LOAD" }, scope.selectedChannelFactoryNamesList.ToArray());
             // The ECU's base period, in ns (10 µs), and its record: 4 slots of 4 bytes a channel (raw =
             // value / 0.5, least significant byte first), the record's first sample at slot 1.
@@ -244,6 +249,7 @@ public class OscilloscopeTests : IDisposable
             }
 
             Singola();
+            Assert.Equal("2", Ecu(scope.XA_ChannelCountAddress.name));
             var lightningChart = Field<Arction.WinForms.Charting.LightningChartUltimate>(chart, "mainChart");
             string speedGuid = scope.chartChannelsGUIDFormFactoryNameDictionary["SPEED"], loadGuid = scope.chartChannelsGUIDFormFactoryNameDictionary["LOAD"];
             double[] sampleTimes = { 0, 0.00001, 0.00002, 0.00003 }, speedTrace = { 600, 700, 800, 500 }, loadTrace = { 20, 30, 40, 10 };
@@ -263,6 +269,27 @@ public class OscilloscopeTests : IDisposable
         }
         // The ECU stand-in's connection is one for the whole process: closed last.
         ecu.SCO_ChiudiServerComunicazione();
+    }
+
+    /// <summary>A third channel ticked while two are shown: the chart drops its series and their Y axes and shows the three.</summary>
+    [Fact]
+    public void ThirdChannelTickedWithTwoShownLoadsTheChart()
+    {
+        Directory.CreateDirectory(Path.Combine(data, "Common"));
+        using (var form = new MainForm())
+        {
+            form.Show();
+            var channels = Field<DevComponents.DotNetBar.SuperGrid.SuperGridControl>(form, "channelEnablingGrid");
+            var chart = Field<ZentaRio.EFIChart>(form, "chart");
+            Tick(channels, 0);
+            Tick(channels, 1);
+            chart.SetAllSeriesVisible(true);
+            Tick(channels, 2);
+            var lightningChart = Field<Arction.WinForms.Charting.LightningChartUltimate>(chart, "mainChart");
+            Assert.True(channels.Enabled);
+            Assert.Equal(new[] { "SPEED", "LOAD", "TPS" }, ProjectLibrary.MyOscilloscope.selectedChannelFactoryNamesList.ToArray());
+            Assert.Equal(3, lightningChart.ViewXY.PointLineSeries.Count);
+        }
     }
 
     [Fact]
