@@ -20,10 +20,18 @@ Partial Public Module ProcessAndWindowModule
         Return FindProcessByWindowNameBool(ProcessName)
     End Function
 
+    Private Delegate Function EnumWindowsProc(ByVal hWnd As IntPtr, ByVal lParam As IntPtr) As Boolean
+    <Runtime.InteropServices.DllImport("user32")>
+    Private Function EnumWindows(ByVal lpEnumFunc As EnumWindowsProc, ByVal lParam As IntPtr) As Boolean
+    End Function
+    <Runtime.InteropServices.DllImport("user32", EntryPoint:="GetWindowTextA", CharSet:=Runtime.InteropServices.CharSet.Ansi)>
+    Private Function GetWindowText(ByVal hWnd As IntPtr, ByVal lpString As System.Text.StringBuilder, ByVal nMaxCount As Integer) As Integer
+    End Function
+
     ''' <summary>
     ''' The main window of the first process whose main window title starts with TitleStart, or zero.
-    ''' Mono gives every main window title as "null": there the window titled TitleStart is found
-    ''' through FindWindow while its program runs (GetProcessNameFromWindowName).
+    ''' Mono gives every main window title as "null": there the first window whose title starts with
+    ''' TitleStart is found among all windows while its program runs (GetProcessNameFromWindowName).
     ''' </summary>
     Public Function FindProcessByStringBeginOfMainwindow(ByVal TitleStart As String) As IntPtr
         For Each p As Process In Process.GetProcesses()
@@ -32,7 +40,16 @@ Partial Public Module ProcessAndWindowModule
             Catch ex As Exception
             End Try
         Next
-        Return FindProcessByWindowName(Nothing, TitleStart)
+        Dim found As IntPtr = IntPtr.Zero
+        If FindProcessByWindowNameBool(TitleStart) Then
+            EnumWindows(Function(hWnd, lParam)
+                            Dim title As New System.Text.StringBuilder(256)
+                            GetWindowText(hWnd, title, title.Capacity)
+                            If title.ToString.StartsWith(TitleStart) Then found = hWnd
+                            Return found = IntPtr.Zero
+                        End Function, IntPtr.Zero)
+        End If
+        Return found
     End Function
 
     Public Function MainManuModuleIsNOTRunning() As Boolean

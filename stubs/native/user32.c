@@ -13,7 +13,8 @@
  * address, and lParam points at the copy there (a ring: a block stays readable until 4 MiB of
  * later blocks have passed). Messages to windows of the sending process itself are left to Mono,
  * as before: nothing is posted. Without a display every look-up finds nothing and nothing is
- * posted. No key reads as pressed, and no window is foreground. */
+ * posted. No key reads as pressed, and no window is foreground. EnumWindows hands on every window
+ * FindWindowA could give, GetWindowTextA its title. */
 #include <X11/Xlib.h>
 #include <X11/extensions/XRes.h>
 #include <fcntl.h>
@@ -157,6 +158,58 @@ void *FindWindowA(const char *className, const char *windowName) {
     }
     pthread_mutex_unlock(&lock);
     return (void *)(uintptr_t)w;
+}
+
+/* EnumWindows hands the callback each titled top-level window, as FindWindowA gives it, until the
+ * callback answers 0; GetWindowTextA copies the title of such a window (the window around it). */
+static int collect(Display *d, Window parent, Window *out, int n, int depth) {
+    Window root, up, *kids = NULL, *inner = NULL;
+    unsigned int k, m, i;
+    char *name;
+    if (!XQueryTree(d, parent, &root, &up, &kids, &k)) return n;
+    for (i = 0; i < k && n < 256; i++) {
+        name = NULL;
+        if (XFetchName(d, kids[i], &name) && name) {
+            XFree(name);
+            if (XQueryTree(d, kids[i], &root, &up, &inner, &m) && m > 0) out[n++] = inner[0];
+            if (inner) XFree(inner);
+            inner = NULL;
+        } else if (depth > 0) {
+            n = collect(d, kids[i], out, n, depth - 1);
+        }
+    }
+    if (kids) XFree(kids);
+    return n;
+}
+
+int EnumWindows(int (*proc)(void *, intptr_t), intptr_t lParam) {
+    Window found[256];
+    int n = 0, i;
+    pthread_mutex_lock(&lock);
+    if (display()) n = collect(dpy, DefaultRootWindow(dpy), found, 0, 1);
+    pthread_mutex_unlock(&lock);
+    for (i = 0; i < n; i++) if (!proc((void *)(uintptr_t)found[i], lParam)) break;
+    return 1;
+}
+
+int GetWindowTextA(void *hWnd, char *text, int max) {
+    Window root, up = 0, *kids = NULL;
+    unsigned int n;
+    char *name = NULL;
+    if (!text || max <= 0) return 0;
+    *text = 0;
+    pthread_mutex_lock(&lock);
+    if (hWnd && display()) {
+        xError = 0;
+        if (XQueryTree(dpy, (Window)(uintptr_t)hWnd, &root, &up, &kids, &n) && !xError
+            && XFetchName(dpy, up, &name) && name) {
+            snprintf(text, max, "%s", name);
+            XFree(name);
+        }
+        if (kids) XFree(kids);
+    }
+    pthread_mutex_unlock(&lock);
+    return (int)strlen(text);
 }
 
 static int attributes(void *hWnd, XWindowAttributes *a) {

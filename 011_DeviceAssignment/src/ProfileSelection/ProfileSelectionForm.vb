@@ -339,6 +339,10 @@ Partial Friend Class ProfileSelectionForm
             MainMenuStartup.SharedData.CheckProfileDatabaseFileHealth(MainMenuStartup.RemoteDeviceManager, MainMenuStartup.DeviceAlterMode, MainMenuStartup.CurrentProfileName)
             SetJalriRiaSettingRegistryValue("UserName", MainMenuStartup.CurrentProfileName)
         End If
+        ' The renamed profile keeps its description and date in the recent profiles; the list's
+        ' sync below drops the old name.
+        Dim _description As String = "", _lastDate As Long
+        If ProfileModule.TryGetProfileInfo(_profileold, _description, _lastDate) Then ProfileModule.StoreProfileInfo(_profilenew, _description, _lastDate)
         ' This is set even when the renamed profile is not the current one.
         My.Forms.MainMenuForm.profilefunctions.Text = MainMenuStartup.CurrentProfileName
         LoadProfileList()

@@ -601,6 +601,9 @@ Module ApplicationModule
       AppWindowState.CalibrationProgressMonitor.CloseMode = 2
     End If
 
+    ' A close that came while the Opener was up (the main menu's) ends the editor through the end
+    ' timer and FormClosing: nothing is written through the main menu's server, which is going.
+    If My.Forms.MainWindow.GetEndTimer().Enabled Then Exit Sub
     ' ExportPending is raised immediately before the export call, and the main menu is enabled
     ' only after the export returns.
     CalibrationWorkspace.WorkspaceStorage.ExportPending = True

@@ -39,6 +39,9 @@ Module StartupModule
         MelriZaCommonModule.ValidationPassed = True
         ' A page is saved with its XML (.WDBX) beside its database.
         AppContext.AppContext.ExportDataWindowEnabled = True
+        ' The main menu is told when the program runs and ends (ProgressValue 1, 2 once the main
+        ' window is shown, then the update timer's and the end's notices).
+        If Not ProcessAndWindowModule.MainManuModuleIsNOTRunning() Then MelriZaCommonModule.ProgressValue = 1
         Return online
     End Function
 

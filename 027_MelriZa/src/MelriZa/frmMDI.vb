@@ -167,6 +167,8 @@ Public Class frmMDI
             AppContext.AppContext.MainForm.Enabled = True
             AppContext.AppContext.MainForm.MainToolStrip.Enabled = True
             AppContext.AppContext.FormFirstLoaded = True
+            ' The start is done: the update timer tells the main menu the program runs.
+            If MelriZaCommonModule.ProgressValue = 1 Then MelriZaCommonModule.ProgressValue = 2
 
         End If
 
