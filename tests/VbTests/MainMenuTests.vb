@@ -118,10 +118,16 @@ Public Class MainMenuTests
         Assert.True(File.Exists(Path.Combine(ProfileDir("TESTB"), "TESTB.PDBX")))
 
         profiles.ListaNomi.Text = "TESTB"
+        profiles.Descrizione.Text = "Bench B"
+        profiles.SaveProfileDescription()
         MainMenuStart.AnswerNextDialog("TESTC")
         profiles.RenameProfileFolder(profiles, profiles.ListaNomi)
         Assert.False(Directory.Exists(ProfileDir("TESTB")))
         Assert.True(File.Exists(Path.Combine(ProfileDir("TESTC"), "TESTC.PDBX")))
+        ' The renamed profile keeps its description.
+        Dim description As String = ""
+        Assert.True(ProfileModule.TryGetProfileInfo("TESTC", description, 0))
+        Assert.Equal("Bench B", description)
 
         ' Exported to a .XIP archive, its files relative to the data folder.
         Dim archive As String = Path.Combine(start.DataDir, "TESTC.XIP")
@@ -213,19 +219,75 @@ Public Class MainMenuTests
         Assert.False(ToolLauncher.IsToolEnabled(3))
     End Sub
 
+    ''' <summary>
+    ''' A tool started by the main menu's launcher from the data folder's Bin (a link, taken away
+    ''' again), and closed once it told the main menu it runs, as the main menu's close closes it;
+    ''' its notices reach the main menu's message window here. The tools look for the main menu by
+    ''' its program: one named ECTMainMenu.exe (the C# shell, waiting for its input) runs meanwhile.
+    ''' </summary>
+    Private Shared messaging As ECTMainMenu.ClsWindowMessaging
+    Private Sub LaunchAndClose(ByVal launch As Action, ByVal running As Func(Of Boolean))
+        Dim menu As String = Path.Combine(start.DataDir, "ECTMainMenu.exe")
+        File.Copy("/usr/lib/mono/4.5/csharp.exe", menu, True)
+        Dim mainMenu As Process = Process.Start(New ProcessStartInfo("mono", menu) With {.UseShellExecute = False, .RedirectStandardInput = True})
+        Process.Start("ln", "-s """ & Path.GetFullPath(Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "Bin")) & """ """ & Path.Combine(start.DataDir, "Bin") & """").WaitForExit()
+        ' One message window for the tests: Mono keeps a released one, which the tools would find first.
+        If messaging Is Nothing Then
+            CommonModuleAC.Register_WM_ECTDN_x()
+            messaging = New ECTMainMenu.ClsWindowMessaging
+        End If
+        MainMenuStartup.IsToolExited = False
+        Dim exited As Boolean
+        Try
+            launch()
+            Assert.True(Pumped(running))
+        Finally
+            WindowStateNotifier.WindowNotifier.CloseAllWindows()
+            exited = Pumped(Function() MainMenuStartup.IsToolExited)
+            mainMenu.Kill()
+            Process.Start("rm", """" & Path.Combine(start.DataDir, "Bin") & """").WaitForExit()
+        End Try
+        Assert.True(exited)
+    End Sub
+
+    ''' <summary>Runs this process's window loop until the condition holds, a minute at most.</summary>
+    Private Shared Function Pumped(ByVal condition As Func(Of Boolean)) As Boolean
+        Dim watch As Stopwatch = Stopwatch.StartNew()
+        Do Until condition() OrElse watch.ElapsedMilliseconds > 60000
+            Application.DoEvents()
+            Threading.Thread.Sleep(100)
+        Loop
+        Return condition()
+    End Function
+
     <Fact>
     Public Sub TheEditorsEndNoticeClearsTheLaunchersGuard()
-        ' The guard Calibrazioni sets when it starts the editor, and the main menu's message window.
-        MainMenuStartup.IsSampling = True
-        CommonModuleAC.Register_WM_ECTDN_x()
-        Dim messaging As New ECTMainMenu.ClsWindowMessaging
-        ' The editor's end notice, as the user32 stand-in posts it from the editor's process into this one's windows.
-        Dim post As Reflection.MethodInfo = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethods(Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).First(Function(m) m.Name = "PostMessage" AndAlso m.GetParameters().Length = 4)
-        post.Invoke(Nothing, New Object() {messaging.Handle, [Enum].ToObject(post.GetParameters()(1).ParameterType, CommonModuleAC.WM_ECTDN_NOTIFY), New IntPtr(MessageModule.Message_Group.MSGGRP_CALIB_EDITOR), IntPtr.Zero})
-        Application.DoEvents()
-        messaging.Dispose()
+        ' A session's recent calibration in the profile's workspace folder: the editor opens its start panel, no Opener.
+        Dim recent As New DataSet("CalibrationEditorRecentWorkspaces")
+        Dim rows As DataTable = recent.Tables.Add("CalibrationContents")
+        For Each column As String In {"Date", "Category", "DeviceName", "DeviceDescription", "Mode", "CalibrationName", "CalibrationType", "CalibrationIndex", "CalibrationObjectIndex"}
+            rows.Columns.Add(column, If(column = "Date", GetType(Date), GetType(String)))
+        Next
+        rows.Rows.Add(Now, "1", "ENGINE", "", "0", "A.TAB", "MAIN", "0", "0")
+        ' The editor's profile is the registry's (written out for it first).
+        EcuServerRegistry.WriteDataPath(".")
+        Dim folder As String = Path.Combine(start.DataDir, "USER", CStr(RegistryUtilityModule.GetJalriRiaSettingRegistryValue("UserName", "DEFAULT")) & ".USR", "Workspace")
+        Directory.CreateDirectory(folder)
+        recent.WriteXml(Path.Combine(folder, "CalibrationEditorRecentWorkspaces"), XmlWriteMode.WriteSchema)
+        ' Calibrazioni's start sets the guard; the editor's main timer tells the main menu it runs, its close that it ended.
+        MainMenuStartup.IsSampling = False
+        MainMenuStartup.IsInitialized = False
+        LaunchAndClose(Sub() ToolLauncher.LaunchCalibrationEditor("1"), Function() MainMenuStartup.IsInitialized)
         Assert.False(MainMenuStartup.IsSampling)
-        Assert.True(MainMenuStartup.IsToolExited)
+    End Sub
+
+    <Fact>
+    Public Sub MelriZasEndNoticeClearsTheLaunchersGuard()
+        ' Visualizzazioni's start sets the guard; MelriZa's update timer tells the main menu it runs, its close that it ended.
+        MainMenuStartup.IsExtendedLogging = False
+        MainMenuStartup.IsReadOnly = False
+        LaunchAndClose(Sub() ToolLauncher.LaunchDisplays(""), Function() MainMenuStartup.IsReadOnly)
+        Assert.False(MainMenuStartup.IsExtendedLogging)
     End Sub
 
     <Fact>
@@ -236,6 +298,12 @@ Public Class MainMenuTests
         Dim tool As Process = Process.Start(New ProcessStartInfo("mono", program) With {.UseShellExecute = False, .RedirectStandardInput = True})
         Try
             Assert.True(Threading.SpinWait.SpinUntil(Function() ProcessAndWindowModule.ProcessDefinedByProcessNameExists(ConstModule.WelneRex_processname), 10000))
+            ' Its window is found by its title's beginning, as when it shows a log.
+            Using chart As New Form With {.Text = "ECT Charting Tool [bench.csv]"}
+                chart.Show()
+                Application.DoEvents()
+                Assert.Equal(chart.Handle, ProcessAndWindowModule.FindProcessByStringBeginOfMainwindow("ECT Charting Tool"))
+            End Using
         Finally
             tool.Kill()
         End Try
