@@ -78,18 +78,20 @@ void _start(void) { for (;;) counter++; }
         Assert.Equal(new[] { "counter" }, vars.Keys);
     }
 
-    // A 64-bit ELF built as a user builds one: 8-byte addresses beside the 32-bit DWARF format's 4-byte
-    // offsets (the unit's line table offset read as 8 bytes hid the variables after it).
+    // A 64-bit ELF built as a user builds one, of two C files: 8-byte addresses beside the 32-bit DWARF format's
+    // 4-byte offsets (the unit's line table offset read as 8 bytes hid the variables after it) and unit lengths
+    // (the next unit sought 8 bytes past this one's end refused the ELF).
     [Fact]
     public void AnalyzeListsTheScalarGlobalsOfA64BitElf()
     {
         string dir = Path.GetDirectoryName(Elf.Value);
-        File.WriteAllText(Path.Combine(dir, "small.c"), "int counter=3; unsigned short speed=100; int table[4]={1,2}; int main(void){return counter+speed+table[1];}");
-        var gcc = Process.Start(new ProcessStartInfo("gcc", "-g -gdwarf-4 -no-pie -o small.elf small.c") { WorkingDirectory = dir, UseShellExecute = false });
+        File.WriteAllText(Path.Combine(dir, "small.c"), "int counter=3; unsigned short speed=100; int table[4]={1,2}; int other(void); int main(void){return counter+speed+table[1]+other();}");
+        File.WriteAllText(Path.Combine(dir, "other.c"), "int level=5; int other(void){return level;}");
+        var gcc = Process.Start(new ProcessStartInfo("gcc", "-g -gdwarf-4 -no-pie -o small.elf small.c other.c") { WorkingDirectory = dir, UseShellExecute = false });
         gcc.WaitForExit();
         Assert.Equal(0, gcc.ExitCode);
         var vars = Analyze(new List<string>(), new List<Dwarf_analyzer.AddressRange>(), out _, out _, Path.Combine(dir, "small.elf"));
-        Assert.Equal(new[] { "counter", "speed", "table[0]", "table[1]", "table[2]", "table[3]" }, vars.Keys);
+        Assert.Equal(new[] { "counter", "speed", "table[0]", "table[1]", "table[2]", "table[3]", "level" }, vars.Keys);
         Assert.Equal((vars["counter"].Address + 4, 2u), (vars["speed"].Address, vars["speed"].byteSize));
     }
 

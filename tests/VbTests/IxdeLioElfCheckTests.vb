@@ -80,6 +80,10 @@ Public Class IxdeLioElfCheckTests
         source.ReadXml(Path.Combine(data.DataDir, "DEVICE", "FUEL.DEV", "FUEL.FW.XML"), XmlReadMode.ReadSchema)
         Assert.Equal("FW", source.Tables("ELFData").Rows(0)("ELFName"))
         Assert.True(CBool(source.Tables("ValidationResult").Rows(0)("OverallValidationResult")))
+
+        ' Validated again with the ELF already in the folder, by its path there: it stays whole (not copied onto itself).
+        Assert.Equal(0, data.Run("/VALIDATE DEVICE/FUEL.DEV/FUEL.XML DEVICE/ELF/FW.ELF"))
+        Assert.Equal(New FileInfo(Path.Combine(data.DataDir, "fw.elf")).Length, New FileInfo(Path.Combine(data.DataDir, "DEVICE", "ELF", "FW.ELF")).Length)
     End Sub
 
     <Fact>

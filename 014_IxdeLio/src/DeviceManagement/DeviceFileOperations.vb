@@ -405,9 +405,9 @@ Friend Module DeviceFileOperations
                 Dim elfName As String = UCase(IO.Path.GetFileNameWithoutExtension(CommandLineOptions.ValidateSecondFileName))
 
                 Dim destElfFile_FullPath As String = IO.Path.Combine(IO.Path.GetDirectoryName(mydirname), "ELF", elfName & ".ELF")
-                ' The paths are compared ignoring case so an ELF file already in the devices' ELF
+                ' The full paths are compared ignoring case so an ELF file already in the devices' ELF
                 ' folder is not copied onto itself. Copy errors are ignored.
-                If CommandLineOptions.ValidateSecondFileName.ToUpper <> destElfFile_FullPath.ToUpper Then
+                If IO.Path.GetFullPath(CommandLineOptions.ValidateSecondFileName).ToUpper <> IO.Path.GetFullPath(destElfFile_FullPath).ToUpper Then
                     Try
                         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(destElfFile_FullPath))
                         IO.File.Copy(CommandLineOptions.ValidateSecondFileName, destElfFile_FullPath, True)

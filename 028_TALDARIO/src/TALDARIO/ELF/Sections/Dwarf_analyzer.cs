@@ -755,7 +755,8 @@ public class Dwarf_analyzer
 
             CU_HeaderList.Add(cu_header);
 
-            file.Seek(start + cu_header.unit_length + address_size, SeekOrigin.Begin);
+            // The next unit follows this one's length and the 4-byte unit_length field before it
+            file.Seek(start + cu_header.unit_length + 4, SeekOrigin.Begin);
 
         } while (file.Position < debug_info_DwarfSection.Start + debug_info_DwarfSection.Length);
 
@@ -830,7 +831,7 @@ public class Dwarf_analyzer
                 frmProgress.SetValue(percentageLoaded);
             }
 
-            file.Position = entry.position + entry.unit_length + address_size;
+            file.Position = entry.position + entry.unit_length + 4;
         } while (file.Position < debug_info_DwarfSection.Start + debug_info_DwarfSection.Length);
 
         percentageLoaded = 100;
