@@ -5,6 +5,7 @@ using System.Collections.ObjectModel;
 using System.ComponentModel;
 using System.Drawing;
 using System.Linq;
+using System.Reflection;
 using System.Windows.Forms;
 using DevComponents.DotNetBar.SuperGrid.Style;
 
@@ -339,7 +340,27 @@ namespace DevComponents.DotNetBar.SuperGrid
             internal bool Rebinding;
             protected override void OnHandleCreated(EventArgs e) { Rebinding = true; try { base.OnHandleCreated(e); } finally { Rebinding = false; } }
             protected override void OnBindingContextChanged(EventArgs e) { Rebinding = true; try { base.OnBindingContextChanged(e); } finally { Rebinding = false; } }
+            /// <summary>A press on a tree row's toggle expands or collapses it; the press, its click and double click choose nothing.</summary>
+            internal Func<Point, bool> Toggle;
+            bool toggled;
+            protected override void OnMouseDown(MouseEventArgs e) { toggled = e.Button == MouseButtons.Left && Toggle != null && Toggle(e.Location); if (!toggled) base.OnMouseDown(e); }
+            protected override void OnMouseUp(MouseEventArgs e) { if (!toggled) base.OnMouseUp(e); }
+            protected override void OnClick(EventArgs e) { if (!toggled) base.OnClick(e); }
+            protected override void OnMouseClick(MouseEventArgs e) { if (!toggled) base.OnMouseClick(e); }
+            protected override void OnDoubleClick(EventArgs e) { if (!toggled) base.OnDoubleClick(e); }
+            protected override void OnMouseDoubleClick(MouseEventArgs e) { if (!toggled) base.OnMouseDoubleClick(e); }
+            /// <summary>Scrolls the rows offset pixels down. Mono's view draws from a first row of its own, which follows its scroll bar only through
+            /// the bar's handler (FirstDisplayedScrollingRowIndex just keeps the number) and goes back to the top when the rows are cleared.</summary>
+            internal void ScrollTo(int offset)
+            {
+                var follow = typeof(DataGridView).GetMethod("OnVScrollBarScroll", BindingFlags.NonPublic | BindingFlags.Instance);
+                var bar = VerticalScrollBar;
+                if (follow == null || Rows.Count == 0) return;
+                bar.Value = Math.Max(bar.Minimum, Math.Min(offset, bar.Maximum));
+                follow.Invoke(this, new object[] { bar, new ScrollEventArgs(ScrollEventType.ThumbPosition, bar.Value) });
+            }
         }
+        const int TreeIndent = 16;
         readonly ShownGrid view = new ShownGrid
         {
             Dock = DockStyle.Fill, AllowUserToAddRows = false, AllowUserToDeleteRows = false, AllowUserToResizeRows = false,
@@ -381,7 +402,39 @@ namespace DevComponents.DotNetBar.SuperGrid
             view.MouseClick += (s, e) => { OnMouseClick(e); OnClick(e); };
             view.MouseDoubleClick += (s, e) => { OnMouseDoubleClick(e); OnDoubleClick(e); };
             view.MouseMove += (s, e) => OnMouseMove(e);
+            view.CellPainting += (s, e) =>
+            {
+                var r = RowAt(e.RowIndex);
+                if (r == null || r.Rows.Count == 0 || e.ColumnIndex != TreeColumn()) return;
+                e.Paint(e.ClipBounds, DataGridViewPaintParts.All);
+                e.Handled = true;
+                var b = new Rectangle(e.CellBounds.X + Level(r) * TreeIndent + 4, e.CellBounds.Y + (e.CellBounds.Height - 9) / 2, 8, 8);
+                e.Graphics.FillRectangle(Brushes.White, b);
+                e.Graphics.DrawRectangle(Pens.Gray, b);
+                e.Graphics.DrawLine(Pens.Black, b.X + 2, b.Y + 4, b.X + 6, b.Y + 4);
+                if (!r.Expanded) e.Graphics.DrawLine(Pens.Black, b.X + 4, b.Y + 2, b.X + 4, b.Y + 6);
+            };
+            view.Toggle = p =>
+            {
+                var hit = view.HitTest(p.X, p.Y);
+                var r = RowAt(hit.RowIndex);
+                if (r == null || r.Rows.Count == 0 || hit.ColumnIndex != TreeColumn()) return false;
+                int x = p.X - view.GetCellDisplayRectangle(hit.ColumnIndex, hit.RowIndex, false).X - Level(r) * TreeIndent;
+                if (x < 0 || x >= TreeIndent) return false;
+                r.Expanded = !r.Expanded;
+                Sync();
+                return true;
+            };
         }
+
+        /// <summary>The first shown column of a tree (ShowTreeButtons, and a row that holds rows), where each row is indented by its level
+        /// and a row that holds rows has its toggle; -1 for no tree.</summary>
+        int TreeColumn()
+        {
+            if (!primary.ShowTreeButtons || !primary.Rows.OfType<GridRow>().Any(r => r.Rows.Count > 0)) return -1;
+            return Enumerable.Range(0, view.Columns.Count).FirstOrDefault(i => view.Columns[i].Visible);
+        }
+        static int Level(GridRow r) { int n = 0; for (var p = r.Parent; p is GridRow; p = p.Parent) n++; return n; }
 
         public GridPanel PrimaryGrid { get { return primary; } set { primary = value ?? new GridPanel(); primary.Owner = this; MarkColumnsDirty(); } }
         public DataGridView GridView { get { return view; } }
@@ -465,6 +518,7 @@ namespace DevComponents.DotNetBar.SuperGrid
                 }
                 var current = CurrentGridCell();
                 var selected = SelectedGridRows().ToList();
+                int offset = view.VerticalScrollingOffset, tree = TreeColumn();
                 view.Rows.Clear();
                 if (view.Columns.Count == 0) return;
                 foreach (var r in VisibleRows(primary, 0))
@@ -474,11 +528,14 @@ namespace DevComponents.DotNetBar.SuperGrid
                     if (r.RowHeight > 0) r.ViewRow.Height = r.RowHeight;
                     if (r.ReadOnly) r.ViewRow.ReadOnly = true;
                     for (int i = 0; i < r.Cells.Count && i < view.Columns.Count; i++) Paint(r.Cells[i], r.ViewRow.Cells[i]);
+                    if (tree >= 0) r.ViewRow.Cells[tree].Style.Padding = new Padding((Level(r) + 1) * TreeIndent, 0, 0, 0);
                 }
+                if (tree >= 0 && view.Rows.Count > 0) view.Columns[tree].MinimumWidth = view.Rows.Cast<DataGridViewRow>().Max(v => v.Cells[tree].Style.Padding.Left + TextRenderer.MeasureText(Convert.ToString(v.Cells[tree].Value), view.Font).Width + 6);
                 if (primary.EnableCellMerging) ShowMerges();
                 view.ClearSelection();
                 foreach (var r in selected) if (r.ViewRow != null && r.ViewRow.DataGridView == view) r.ViewRow.Selected = true;
                 if (current != null && current.View != null && current.View.Visible) view.CurrentCell = current.View;
+                if (offset > 0) view.ScrollTo(offset);
             }
             finally { syncing = false; }
         }

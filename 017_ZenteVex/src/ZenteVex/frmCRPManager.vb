@@ -1005,7 +1005,7 @@ Partial Public Class frmCRPManager
 
             StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, CallerName, "Directory", s, False, False)
 
-            Dim ff As List(Of String) = ConnectionManager.StringaToStringList(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, CallerName, "DirectoryH", False), s)
+            Dim ff As List(Of String) = ConnectionManager.AddPathToHistory(StartupModule.SharedData.Carica_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, CallerName, "DirectoryH", False), s)
             Dim f As String = ConnectionManager.JoinPathHistory(ff)
 
             StartupModule.SharedData.Salva_Settaggi(StartupModule.RemoteDeviceManager, StartupModule.DeviceAlterMode, ConfigLocations.UserFileName, CallerName, "DirectoryH", f, False, False)
