@@ -190,8 +190,10 @@ Public Class ZenteVexTests
     End Sub
 
     ' A device made by the device manager (/CREATE: the template's main calibration area, TAB, 256 bytes at
-    ' 0x1000), with its main descriptor added, as the device editor adds it; the device list made again.
+    ' 0x1000), with its main descriptor and a flash area for firmware (a CRP package's device) added, as the device editor
+    ' adds them; the device list made again.
     Private Sub CreateDevice()
+        If Directory.Exists(Path.Combine(start.DataDir, "DEVICE", "ENGINE.DEV")) Then Exit Sub
         ' The device manager runs from the data folder's Bin (a link, taken away again: the main menu's tests find no tool there).
         Process.Start("ln", "-s """ & BinDir & """ """ & Path.Combine(start.DataDir, "Bin") & """").WaitForExit()
         Dim info As New ProcessStartInfo("mono", """" & Path.Combine(BinDir, "IxdeLio.exe") & """ /CREATE ENGINE 5") With {.WorkingDirectory = start.DataDir, .UseShellExecute = False}
@@ -203,6 +205,10 @@ Public Class ZenteVexTests
         Dim device As New DataSet()
         device.ReadXml(Path.Combine(start.DataDir, "DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlReadMode.ReadSchema)
         device.Tables("CalibrationTypes").Rows.Add("MAIN", 1, "0x1000")
+        Dim flash As DataRow = device.Tables("MemoryMap").NewRow()
+        flash.ItemArray = device.Tables("MemoryMap").Rows(0).ItemArray
+        flash("ID") = "BIN" : flash("ToDeviceVia") = 2 : flash("CalibrationType") = 0 : flash("Counter") = 2 : flash("FlashCodeStart") = &H8000 : flash("FlashCodeSize") = 4096
+        device.Tables("MemoryMap").Rows.Add(flash)
         device.WriteXml(Path.Combine(start.DataDir, "DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
         File.Delete(Path.Combine(start.DataDir, "DEVICE", "Device.DLIX"))
         File.Delete(Path.Combine(start.DataDir, "DEVICE", "Devices.xml"))
@@ -245,8 +251,10 @@ Public Class ZenteVexTests
     End Function
 
     ' Runs a page's command, answering the windows it opens as the user does: the map's name (input boxes) with name,
-    ' the save window with the file saved, any question (the profile's, such as a header's update) with No.
-    Private Shared Sub Answered(ByVal command As Action, ByVal name As String, ByVal saved As String)
+    ' the save window with the file saved, any question (the profile's, such as a header's update) with No; the messages
+    ' closed, each as its title and text.
+    Private Shared Function Answered(ByVal command As Action, ByVal name As String, ByVal saved As String) As List(Of String)
+        Dim messages As New List(Of String)
         Dim answer As New Timer With {.Interval = 200}
         AddHandler answer.Tick, Sub()
                                     For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
@@ -264,6 +272,8 @@ Public Class ZenteVexTests
                                             parts.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = saved
                                             save.PerformClick()
                                         ElseIf f.Modal Then
+                                            Dim text As Reflection.FieldInfo = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                            If text IsNot Nothing Then messages.Add(f.Text & ": " & CStr(text.GetValue(f)).Trim())
                                             f.Close()
                                         End If
                                     Next
@@ -274,7 +284,8 @@ Public Class ZenteVexTests
         Finally
             answer.Dispose()
         End Try
-    End Sub
+        Return messages
+    End Function
 
     ''' <summary>
     ''' Behind the key (the rights set here): a main map of the test's own, chosen in a folder under the data folder on
@@ -309,6 +320,35 @@ Public Class ZenteVexTests
         Dim saved As String = Path.Combine(start.DataDir, "MAPS", "BACK.TAB")
         Answered(Sub() receive.ReceiveCommand.PerformClick(), "MAP1", saved)
         Assert.Equal(map, File.ReadAllBytes(saved))
+    End Sub
+
+    ''' <summary>
+    ''' The receive page's button while the ECU gives no static table (0 at the stand-in's address 0): the message says so,
+    ''' under its title.
+    ''' </summary>
+    <Fact>
+    Public Sub ReceiveWithoutStaticTableSaysWhatFailed()
+        CreateDevice()
+        EcuMemory(0, 4, {0, 0, 0, 0})
+        Directory.CreateDirectory(Path.Combine(start.DataDir, "MAPS"))
+        Dim receive As ZenteVex.frmReceive = OpenPage(Of ZenteVex.frmReceive)("receivemainmapmenu", "MAPS")
+        Assert.Equal({"Errore di comunicazione: La centralina non fornisce la tabella statica."}, Answered(Sub() receive.ReceiveCommand.PerformClick(), "", ""))
+    End Sub
+
+    ''' <summary>
+    ''' The CRP page's folder history (the profile's DirectoryH) holds a folder chosen twice once.
+    ''' </summary>
+    <Fact>
+    Public Sub CrpHistoryHoldsAFolderChosenTwiceOnce()
+        CreateDevice()
+        Directory.CreateDirectory(Path.Combine(start.DataDir, "CRP"))
+        ' The programmer started on another page, then its CRP pages turned on, as its settings page does.
+        OpenPage(Of ZenteVex.frmReceive)("receivemainmapmenu", "CRP")
+        PriteVia.StartupModule.HdpCrpEnabled = 1
+        OpenPage(Of ZenteVex.frmCRPManager)("HDRCRPmenu", "CRP")
+        OpenPage(Of ZenteVex.frmCRPManager)("HDRCRPmenu", "CRP")
+        Dim history As String = PriteVia.StartupModule.SharedData.Carica_Settaggi(PriteVia.StartupModule.RemoteDeviceManager, PriteVia.StartupModule.DeviceAlterMode, ApplicationContext.ConfigLocations.UserFileName, "HDRCRP_page", "DirectoryH", False)
+        Assert.Single(history.Split("|"c), Function(folder) folder.EndsWith("\CRP", StringComparison.OrdinalIgnoreCase))
     End Sub
 
 End Class
