@@ -532,7 +532,9 @@ namespace DevComponents.DotNetBar.SuperGrid
                     for (int i = 0; i < r.Cells.Count && i < view.Columns.Count; i++) Paint(r.Cells[i], r.ViewRow.Cells[i]);
                     if (tree >= 0) r.ViewRow.Cells[tree].Style.Padding = new Padding((Level(r) + 1) * TreeIndent, 0, 0, 0);
                 }
-                if (tree >= 0 && view.Rows.Count > 0) view.Columns[tree].MinimumWidth = view.Rows.Cast<DataGridViewRow>().Max(v => v.Cells[tree].Style.Padding.Left + TextRenderer.MeasureText(Convert.ToString(v.Cells[tree].Value), view.Font).Width + 6);
+                // Wide enough for the indented names, up to the view's width: a horizontal bar could leave no whole row shown,
+                // where Mono's current-cell move reads a row before the first.
+                if (tree >= 0 && view.Rows.Count > 0) view.Columns[tree].MinimumWidth = Math.Max(2, Math.Min(view.ClientSize.Width - SystemInformation.VerticalScrollBarWidth, view.Rows.Cast<DataGridViewRow>().Max(v => v.Cells[tree].Style.Padding.Left + TextRenderer.MeasureText(Convert.ToString(v.Cells[tree].Value), view.Font).Width + 6)));
                 if (primary.EnableCellMerging) ShowMerges();
                 view.ClearSelection();
                 foreach (var r in selected) if (r.ViewRow != null && r.ViewRow.DataGridView == view) r.ViewRow.Selected = true;

@@ -160,14 +160,15 @@ void *FindWindowA(const char *className, const char *windowName) {
     return (void *)(uintptr_t)w;
 }
 
-/* EnumWindows hands the callback each titled top-level window, as FindWindowA gives it, until the
- * callback answers 0; GetWindowTextA copies the title of such a window (the window around it). */
+/* EnumWindows hands the callback each titled top-level window, as FindWindowA gives it, the top of
+ * the stacking order (the newest) first, until the callback answers 0; GetWindowTextA copies the
+ * title of such a window (the window around it). */
 static int collect(Display *d, Window parent, Window *out, int n, int depth) {
     Window root, up, *kids = NULL, *inner = NULL;
     unsigned int k, m, i;
     char *name;
     if (!XQueryTree(d, parent, &root, &up, &kids, &k)) return n;
-    for (i = 0; i < k && n < 256; i++) {
+    for (i = k; i-- > 0 && n < 1024;) {
         name = NULL;
         if (XFetchName(d, kids[i], &name) && name) {
             XFree(name);
@@ -183,7 +184,7 @@ static int collect(Display *d, Window parent, Window *out, int n, int depth) {
 }
 
 int EnumWindows(int (*proc)(void *, intptr_t), intptr_t lParam) {
-    Window found[256];
+    Window found[1024];
     int n = 0, i;
     pthread_mutex_lock(&lock);
     if (display()) n = collect(dpy, DefaultRootWindow(dpy), found, 0, 1);
