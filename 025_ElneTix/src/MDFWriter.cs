@@ -40,7 +40,7 @@ namespace ElneTix
                 {
                     Action<string, int> text = (s, n) => { byte[] b = new byte[n]; enc.GetBytes(s ?? "", 0, Math.Min((s ?? "").Length, n), b, 0); w.Write(b); };
                     // identification block
-                    text("MDF", 8); text("3.30", 8); text("WelneRex", 8);
+                    text("MDF     ", 8); text("3.30    ", 8); text("WelneRex", 8);
                     w.Write((ushort)0); w.Write((ushort)0); w.Write((ushort)330); w.Write((ushort)1252); w.Write(new byte[32]);
                     long hd = w.BaseStream.Position, tx = hd + 208;
                     byte[] commentBytes = enc.GetBytes(comment + "\0");

@@ -42,7 +42,9 @@ public class ChartingToolTests
     [Fact]
     public void OpensMdf3LogWithItsChannelValuesAndTimes()
     {
-        Assert.True(Open(WriteMdfLog(), out var sessions, out _));
+        string file = WriteMdfLog();
+        Assert.Equal("MDF     3.30    WelneRex", System.Text.Encoding.ASCII.GetString(File.ReadAllBytes(file), 0, 24));
+        Assert.True(Open(file, out var sessions, out _));
         PartClass part = Assert.Single(Assert.Single(sessions).parti);
         Assert.Equal(new[] { "EngineSpeed", "CoolantTemperature" }, new[] { (string)part.Channels.Rows[0]["Name"], (string)part.Channels.Rows[1]["Name"] });
         Assert.Equal("rpm", part.Channels.Rows[0]["Unit"]);
