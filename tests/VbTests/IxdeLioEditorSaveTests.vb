@@ -198,7 +198,7 @@ Public Class IxdeLioEditorSaveTests
     End Sub
 
     <Fact>
-    Public Sub TheChannelsBarShowsTheChannelChosenInTheList()
+    Public Sub TheChannelsBarShowsTheChannelChosenInTheListAndAnAddressTypedInItsRowIsSaved()
         Assert.Equal(0, data.Run("/CREATE PUMP 9"))
         Dim window As Form = OpenWindow("PUMP")
         CType(Member(window, "MainTabs"), TabControl).SelectedTab = CType(Member(window, "TabPageChannels"), TabPage)
@@ -214,8 +214,16 @@ Public Class IxdeLioEditorSaveTests
             grid.CurrentCell = grid.Rows(If(name = "RPM", 0, 1)).Cells("FactoryName")
             Assert.Equal(name, Member(channels, "ChannelsBar").GetItemvalue(0))
         Next
+        ' The second row's Address made current from the first row, edited and typed into as a user does.
+        grid.CurrentCell = grid.Rows(1).Cells("Address")
+        Assert.True(grid.BeginEdit(True))
+        grid.EditingControl.Text = "8192"
+        Assert.True(grid.EndEdit())
         CType(Member(window, "salvaToolStripMenuItem"), ToolStripItem).PerformClick()
         window.Close()
+        Dim saved As New DataSet
+        saved.ReadXml(data.DeviceFile("PUMP"), XmlReadMode.InferSchema)
+        Assert.Equal("8192", saved.Tables("Channels").Select("FactoryName = 'TPS'").Single()("Address"))
     End Sub
 
     <Fact>

@@ -137,10 +137,8 @@ Public Class IxdeLioTests
         Assert.False(CBool(device.Tables("ValidationResult").Rows(0)("OverallValidationResult")))
     End Sub
 
-    <Fact>
-    Public Sub TheDeviceListDuplicatesAndDeletesADevice()
-        Assert.Equal(0, data.Run("/CREATE VALVE 8"))
-        ' The device list as the start makes it, with its server object in this process.
+    ''' <summary>The device list as the start makes it, with its server object in this process.</summary>
+    Private Shared Function ShowDeviceList() As IxdeLio.FrmDeviceList
         Dim vars As IxdeLioSharedVariablesClass = IxdeLio.Generico.SharedVars
         vars.ApplicationMenu = New DataSet
         vars.CommonMenu = New DataSet
@@ -154,6 +152,13 @@ Public Class IxdeLioTests
         list.Show()
         DeviceManagement.DeviceFileOperations.RefreshDeviceList(True, True, True)
         Application.DoEvents()
+        Return list
+    End Function
+
+    <Fact>
+    Public Sub TheDeviceListDuplicatesAndDeletesADevice()
+        Assert.Equal(0, data.Run("/CREATE VALVE 8"))
+        Dim list As IxdeLio.FrmDeviceList = ShowDeviceList()
         Dim SelectDevice = Sub(name As String)
                                For Each row As DevComponents.DotNetBar.SuperGrid.GridRow In list.ListaDeviceSuperGrid.PrimaryGrid.Rows.Cast(Of Object).ToList()
                                    If CStr(row.Cells("ValueColumn").Value) = name Then row.SetActive()
@@ -177,6 +182,24 @@ Public Class IxdeLioTests
         answers.Stop()
         Assert.False(Directory.Exists(Path.GetDirectoryName(data.DeviceFile("VALVE2"))))
         Assert.True(File.Exists(data.DeviceFile("VALVE")))
+        list.Hide()
+    End Sub
+
+    <Fact>
+    Public Sub PropertiesShowsAndHidesTheCommunicationColumnsAndKeepsTheChoice()
+        Assert.Equal(0, data.Run("/CREATE THROTTLE 4"))
+        IxdeLio.Generico.ApplicationLevelSettingsObj = New ECTGPSettings(Environment.SpecialFolder.ApplicationData, "IxdeLio")
+        Light_ECTDN.CommandLineOptions.ShowDeviceProperties = False
+        Dim list As IxdeLio.FrmDeviceList = ShowDeviceList()
+        Dim grid As DevComponents.DotNetBar.SuperGrid.GridPanel = list.ListaDeviceSuperGrid.PrimaryGrid
+        Assert.False(grid.Columns.Contains("ToECU_IDAppColumn"))
+        ' On: the device's CAN id (its address times 8) in its column at once, and on at the next start.
+        list.tipoprop.PerformClick()
+        Dim row As DevComponents.DotNetBar.SuperGrid.GridRow = grid.Rows.Cast(Of DevComponents.DotNetBar.SuperGrid.GridRow).Single(Function(r) CStr(r.Cells("ValueColumn").Value) = "THROTTLE")
+        Assert.Equal("0x20", row.Cells("ToECU_IDAppColumn").Value)
+        Assert.Equal("True", New ECTGPSettings(Environment.SpecialFolder.ApplicationData, "IxdeLio").GetGeneralSetting("DeviceProperties", "").settingValue)
+        list.tipoprop.PerformClick()
+        Assert.False(grid.Columns.Contains("ToECU_IDAppColumn"))
         list.Hide()
     End Sub
 

@@ -500,7 +500,7 @@ Friend Module DeviceFileOperations
         My.Forms.FrmDeviceList.ListaDeviceSuperGrid.Refresh()
         Dim Elencocolonne As List(Of String)
         ' The communication columns are added only when CommandLineOptions asks for them.
-        If CommandLineOptions.ShowCommunicationColumns Then
+        If CommandLineOptions.ShowDeviceProperties Then
             Elencocolonne = New List(Of String) From {
                 "ValueColumn",
                 "DeviceVersionColumn",

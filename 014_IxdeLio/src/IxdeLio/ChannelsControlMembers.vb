@@ -188,7 +188,9 @@ Partial Public Class ChannelsControl
         IndiceRecordCanaleCorrenteBase0 = indice
         ChannelsNavigator.BindingSource.Position = indice
         If ricarica Then ChannelsNavigator.BindingSource.ResetCurrentItem()
-        If indice < CHANNELS_ALL.Rows.Count AndAlso CHANNELS_ALL.Columns.Count > 0 Then CHANNELS_ALL.CurrentCell = CHANNELS_ALL.Rows(indice).Cells(CHANNELS_ALL.FirstDisplayedScrollingColumnIndex)
+        ' Only the row changes: the column stays the one the user chose.
+        Dim cella As DataGridViewCell = CHANNELS_ALL.CurrentCell
+        If indice < CHANNELS_ALL.Rows.Count AndAlso CHANNELS_ALL.Columns.Count > 0 AndAlso (cella Is Nothing OrElse cella.RowIndex <> indice) Then CHANNELS_ALL.CurrentCell = CHANNELS_ALL.Rows(indice).Cells(If(cella Is Nothing, CHANNELS_ALL.FirstDisplayedScrollingColumnIndex, cella.ColumnIndex))
         MostraCanaleSullaBarra(CType(ChannelsNavigator.BindingSource.Current, DataRowView).Row)
     End Sub
 

@@ -268,7 +268,7 @@ Partial Public Class ScalingsControl
             ' entering an empty key abandons the insert, and the new row is discarded.
             Do
                 Dim badChars() As String = {}
-                ' Keys are limited to 12 characters from the listed set and are stored
+                ' Prompt 12 asks the name; keys take the listed characters and are stored
                 ' upper-cased. The proposal is the ID derived from the edited values.
                 inputKey = Filtered_Gestione_InputBox(SharedVars, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 12, badChars, id, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_-", err, False).ToUpper
                 If err Then Exit Sub
@@ -372,7 +372,7 @@ Partial Public Class ScalingsControl
     Private Sub BUTTON_CHANGESCALINGNAME_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles BUTTON_CHANGESCALINGNAME.Click
         Dim AllowedChars() As String = {}
         Dim checkCancelled As Boolean
-        ' Renaming allows up to 22 characters, unlike the 12 allowed when adding. The answer is
+        ' Prompt 22 asks the new name (prompt 12 when adding). The answer is
         ' upper-cased before validation.
         Dim CondId_answer As String = Filtered_Gestione_InputBox(SharedVars, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, 22, AllowedChars, SCALING_ID.Text, "QWERTYUIOPASDFGHJKLZXCVBNMqwertyuiopasdfghjklzxcvbnm1234567890_-", checkCancelled, False).ToUpper
 
