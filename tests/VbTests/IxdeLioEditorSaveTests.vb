@@ -250,6 +250,9 @@ Public Class IxdeLioEditorSaveTests
     Public Sub AGroupAddedInTheGroupsPanelIsShownAndSaved()
         Assert.Equal(0, data.Run("/CREATE VALVE 2"))
         Dim window As Form = OpenWindow("VALVE")
+        ' A channel first: the panel lists the channels in no group beside the calibration objects.
+        MainMenuStart.AnswerNextDialog("1")
+        CType(Member(CallModule("IxdeLio.EditorPages", "GetChannelsControl"), "ChannelsNavigator_AddNewItem"), ToolStripItem).PerformClick()
         CType(Member(window, "MainTabs"), TabControl).SelectedTab = CType(Member(window, "TabPageGroups"), TabPage)
         Application.DoEvents()
         Dim groups As Object = CallModule("IxdeLio.EditorPages", "GetGroupsControl")

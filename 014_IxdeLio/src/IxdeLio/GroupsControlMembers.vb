@@ -89,9 +89,11 @@ Partial Public Class GroupsControl
             If tabella.TableName = "Groups" OrElse Not tabella.Columns.Contains("GroupID") OrElse Not tabella.Columns.Contains("FactoryName") Then Continue For
             For Each riga As DataRow In tabella.Rows
                 If riga.RowState = DataRowState.Deleted Then Continue For
+                ' Channels have no CalibrationTypeID, TabAdr or OffsetByte: those read as empty.
+                Dim campo = Function(nome As String) If(tabella.Columns.Contains(nome), StringaNonNull(riga, nome), "")
                 If scelto(StringaNonNull(riga, "GroupID").ToUpper.Split({";"c}, StringSplitOptions.RemoveEmptyEntries)) Then
-                    lista.Add(New DatiRicerca With {.GrupponeOutput = StringaNonNull(riga, "FactoryName"), .AttributoOutput = StringaNonNull(riga, "CalibrationTypeID"), .NomeParentTable = tabella.TableName,
-                        .OffsetTable = CInt(Val(StringaNonNull(riga, "TabAdr"))), .OffsetLogico = CInt(Val(StringaNonNull(riga, "OffsetByte")))})
+                    lista.Add(New DatiRicerca With {.GrupponeOutput = StringaNonNull(riga, "FactoryName"), .AttributoOutput = campo("CalibrationTypeID"), .NomeParentTable = tabella.TableName,
+                        .OffsetTable = CInt(Val(campo("TabAdr"))), .OffsetLogico = CInt(Val(campo("OffsetByte")))})
                 End If
             Next
         Next
