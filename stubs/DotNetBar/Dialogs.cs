@@ -94,10 +94,11 @@ namespace DevComponents.DotNetBar
         {
             if (parent == null || parent.IsDisposed) return;
             Control host = parent.FindForm() ?? parent;
+            // No border: Mono sizes a label without it, and its text, left no room, is not drawn.
             var label = new Label
             {
                 AutoSize = true, Text = message ?? "", Image = image, ImageAlign = ContentAlignment.MiddleLeft,
-                BackColor = ToastBackColor, ForeColor = ToastForeColor, BorderStyle = BorderStyle.FixedSingle,
+                BackColor = ToastBackColor, ForeColor = ToastForeColor,
                 Padding = new Padding(image != null ? image.Width + 8 : 8, 8, 8, 8)
             };
             if (ToastFont != null) label.Font = ToastFont;
@@ -107,6 +108,8 @@ namespace DevComponents.DotNetBar
             label.Location = new Point(col == 0 ? 8 : col == 1 ? (c.Width - s.Width) / 2 : c.Width - s.Width - 8,
                                        row == 0 ? 8 : row == 1 ? (c.Height - s.Height) / 2 : c.Height - s.Height - 8);
             label.BringToFront();
+            // Painted now: while the caller's thread stays busy (its timers) the label would go unpainted until its time was up.
+            label.Refresh();
             var timer = new Timer { Interval = Math.Max(1, timeoutInterval) };
             timer.Tick += (o, e) => { timer.Dispose(); host.Controls.Remove(label); label.Dispose(); };
             timer.Start();

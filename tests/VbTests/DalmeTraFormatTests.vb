@@ -40,6 +40,21 @@ Public Class DalmeTraFormatTests
     End Sub
 
     <Fact>
+    Public Sub ACdfxWithAChecksumImportsBackItsValuesAndChecksum()
+        DalmeTraDevice.UseCalibrationDevice(checksum:=True)
+        File.WriteAllText("MAP.TAB", "1 2 3 4 5 6 7 8 9 10 11 12 7 11 5 5" & vbCrLf)
+        Dim opened As Byte() = DalmeTraDevice.Opened("MAP.TAB")
+        Save("OUT.CDFX")
+        ' The checksum as stored, 0x0505, among the values and in the instance added after the maps.
+        Assert.Equal(3, File.ReadAllText("OUT.CDFX").Split({"<V>1285</V>"}, StringSplitOptions.None).Length)
+        Dim table As Byte() = AppState.CalibrationGlobals.Calibrations(0).Tabella_array_0based
+        Array.Clear(table, 0, 3)
+        Array.Clear(table, 14, 2)
+        AppState.CalibrationGlobals.CalibrationMenus(0).ImportValues(TalvaLor.Calibration.KeyFieldEnum.FactoryName, "|CDFX|", Path.GetFullPath("OUT.CDFX"))
+        Assert.Equal(opened, AppState.CalibrationGlobals.Calibrations(0).Tabella_array_0based.Take(16).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub AnEcsxExportedChangedAndImportedChangesTheValues()
         DalmeTraDevice.UseCalibrationDevice()
         File.WriteAllText("MAP.TAB", "1 2 3 4 5 6 7 8 9 10 11 12 13 14 15 16" & vbCrLf)

@@ -153,6 +153,8 @@ Partial Public Class CalibC
         For Each box As ToolStripTextBox In {correzione_percentuale_valore, correzione_assoluta_valore, Valore_input_diretto, BP3D_TEXT}
             box.AutoSize = False
             box.Width = 60
+            ' Mono lays a tool strip's text box out at its text's width, whatever its AutoSize.
+            box.TextBox.MinimumSize = New Size(60, 0)
         Next
 
         MenuStrip2d.Items.Clear()
