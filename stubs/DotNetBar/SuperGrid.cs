@@ -349,16 +349,27 @@ namespace DevComponents.DotNetBar.SuperGrid
             protected override void OnMouseClick(MouseEventArgs e) { if (!toggled) base.OnMouseClick(e); }
             protected override void OnDoubleClick(EventArgs e) { if (!toggled) base.OnDoubleClick(e); }
             protected override void OnMouseDoubleClick(MouseEventArgs e) { if (!toggled) base.OnMouseDoubleClick(e); }
-            /// <summary>Scrolls the rows offset pixels down. Mono's view draws from a first row of its own, which follows its scroll bar only through
-            /// the bar's handler (FirstDisplayedScrollingRowIndex just keeps the number) and goes back to the top when the rows are cleared.</summary>
+            /// <summary>Scrolls the rows offset pixels down, no further than the last row at the bottom. Mono's view draws from a first row of its own,
+            /// which follows its scroll bar only through the bar's handler (FirstDisplayedScrollingRowIndex just keeps the number), goes back to the top
+            /// when the rows are cleared and keeps the offset and the bar's range of before until it is painted: both are set here.</summary>
             internal void ScrollTo(int offset)
             {
-                var follow = typeof(DataGridView).GetMethod("OnVScrollBarScroll", BindingFlags.NonPublic | BindingFlags.Instance);
+                const BindingFlags inner = BindingFlags.NonPublic | BindingFlags.Instance;
+                var follow = typeof(DataGridView).GetMethod("OnVScrollBarScroll", inner);
+                if (follow == null) return;
+                typeof(DataGridView).GetMethod("RefreshScrollBars", inner)?.Invoke(this, null);
                 var bar = VerticalScrollBar;
-                if (follow == null || Rows.Count == 0) return;
+                offset = Math.Max(0, Math.Min(offset, Top(Rows.Count) - RowsHeight));
                 bar.Value = Math.Max(bar.Minimum, Math.Min(offset, bar.Maximum));
-                follow.Invoke(this, new object[] { bar, new ScrollEventArgs(ScrollEventType.ThumbPosition, bar.Value) });
+                Scrolling = true;
+                try { follow.Invoke(this, new object[] { bar, new ScrollEventArgs(ScrollEventType.ThumbPosition, offset) }); }
+                finally { Scrolling = false; }
             }
+            internal bool Scrolling;
+            /// <summary>The top of row index in the rows laid out one under the other; the height they take for Rows.Count.</summary>
+            internal int Top(int index) { return Rows.Cast<DataGridViewRow>().Take(index).Where(r => r.Visible).Sum(r => r.Height); }
+            /// <summary>The height the rows are shown in.</summary>
+            internal int RowsHeight { get { return ClientSize.Height - (ColumnHeadersVisible ? ColumnHeadersHeight : 0) - (HorizontalScrollBar.Visible ? HorizontalScrollBar.Height : 0); } }
         }
         const int TreeIndent = 16;
         readonly ShownGrid view = new ShownGrid
@@ -369,6 +380,8 @@ namespace DevComponents.DotNetBar.SuperGrid
         GridPanel primary;
         bool dirty = true, columnsDirty = true, pending, syncing, activating, moving;
         GridCell lastActive;
+        /// <summary>The row last brought into view: it stays in view as the view is laid out, until the grid is scrolled otherwise.</summary>
+        GridRow ensured;
 
         public SuperGridControl()
         {
@@ -394,7 +407,8 @@ namespace DevComponents.DotNetBar.SuperGrid
                 if (r != null && r.Rows.Count > 0 && primary.RowDoubleClickBehavior == RowDoubleClickBehavior.ExpandCollapse) r.Expanded = !r.Expanded;
             };
             view.CellValidated += (s, e) => { var c = CellAt(e.RowIndex, e.ColumnIndex); if (c != null && !syncing) CellValidated?.Invoke(this, new GridCellValidatedEventArgs(primary, c)); };
-            view.Scroll += (s, e) => Scroll?.Invoke(this, new GridScrollEventArgs(primary, e));
+            view.Scroll += (s, e) => { if (syncing) return; if (!view.Scrolling) ensured = null; Scroll?.Invoke(this, new GridScrollEventArgs(primary, e)); };
+            view.Resize += (s, e) => { if (ensured != null) ShowRow(ensured); };
             view.DataError += (s, e) => e.ThrowException = false;
             view.KeyDown += (s, e) => OnKeyDown(e);
             view.KeyUp += (s, e) => OnKeyUp(e);
@@ -436,7 +450,7 @@ namespace DevComponents.DotNetBar.SuperGrid
             if (!primary.ShowTreeButtons || !primary.Rows.OfType<GridRow>().Any(r => r.Rows.Count > 0)) return -1;
             return Enumerable.Range(0, view.Columns.Count).FirstOrDefault(i => view.Columns[i].Visible);
         }
-        static int Level(GridRow r) { int n = 0; for (var p = r.Parent; p is GridRow; p = p.Parent) n++; return n; }
+        static int Level(GridElement r) { int n = 0; for (var p = r.Parent; p != null; p = p.Parent) if (p is GridRow) n++; return n; }
 
         public GridPanel PrimaryGrid { get { return primary; } set { primary = value ?? new GridPanel(); primary.Owner = this; MarkColumnsDirty(); } }
         public DataGridView GridView { get { return view; } }
@@ -496,7 +510,13 @@ namespace DevComponents.DotNetBar.SuperGrid
             {
                 dirty = false;
                 ApplySettings();
-                if (columnsDirty)
+                var current = CurrentGridCell();
+                var selected = SelectedGridRows().ToList();
+                var top = TopRow();
+                var rows = VisibleRows(primary, 0).ToList();
+                // A nested panel's rows show all their cells: the view has as many columns as the widest panel shown.
+                int width = Math.Max(primary.Columns.Count, rows.Select(e => e.GridPanel.Columns.Count).DefaultIfEmpty(0).Max());
+                if (columnsDirty || view.Columns.Count != width)
                 {
                     columnsDirty = false;
                     view.Rows.Clear();
@@ -517,29 +537,46 @@ namespace DevComponents.DotNetBar.SuperGrid
                         else if (c.AutoSizeMode == ColumnAutoSizeMode.DisplayedCells) col.AutoSizeMode = DataGridViewAutoSizeColumnMode.DisplayedCells;
                         view.Columns.Add(col);
                     }
+                    while (view.Columns.Count < width) view.Columns.Add(new DataGridViewTextBoxColumn { SortMode = DataGridViewColumnSortMode.NotSortable, AutoSizeMode = DataGridViewAutoSizeColumnMode.AllCells });
                 }
-                var current = CurrentGridCell();
-                var selected = SelectedGridRows().ToList();
-                int offset = view.VerticalScrollingOffset, tree = TreeColumn();
+                int tree = TreeColumn();
                 view.Rows.Clear();
                 if (view.Columns.Count == 0) return;
-                foreach (var r in VisibleRows(primary, 0))
+                foreach (var e in rows)
                 {
-                    r.ViewRow = view.Rows[view.Rows.Add()];
-                    r.ViewRow.Tag = r;
-                    if (r.RowHeight > 0) r.ViewRow.Height = r.RowHeight;
-                    if (r.ReadOnly) r.ViewRow.ReadOnly = true;
-                    for (int i = 0; i < r.Cells.Count && i < view.Columns.Count; i++) Paint(r.Cells[i], r.ViewRow.Cells[i]);
-                    if (tree >= 0) r.ViewRow.Cells[tree].Style.Padding = new Padding((Level(r) + 1) * TreeIndent, 0, 0, 0);
+                    var v = view.Rows[view.Rows.Add()];
+                    v.Tag = e;
+                    var r = e as GridRow;
+                    if (r != null)
+                    {
+                        r.ViewRow = v;
+                        if (r.RowHeight > 0) r.ViewRow.Height = r.RowHeight;
+                        if (r.ReadOnly) r.ViewRow.ReadOnly = true;
+                        for (int i = 0; i < r.Cells.Count && i < view.Columns.Count; i++) Paint(r.Cells[i], r.ViewRow.Cells[i]);
+                    }
+                    else
+                    {
+                        // A nested panel's own column headers.
+                        v.ReadOnly = true; v.DefaultCellStyle.BackColor = SystemColors.Control;
+                        for (int i = 0; i < e.GridPanel.Columns.Count; i++) v.Cells[i].Value = e.GridPanel.Columns[i].HeaderText;
+                    }
+                    if (tree >= 0) v.Cells[tree].Style.Padding = new Padding((Level(e) + 1) * TreeIndent, 0, 0, 0);
                 }
                 // Wide enough for the indented names, up to the view's width: a horizontal bar could leave no whole row shown,
-                // where Mono's current-cell move reads a row before the first.
-                if (tree >= 0 && view.Rows.Count > 0) view.Columns[tree].MinimumWidth = Math.Max(2, Math.Min(view.ClientSize.Width - SystemInformation.VerticalScrollBarWidth, view.Rows.Cast<DataGridViewRow>().Max(v => v.Cells[tree].Style.Padding.Left + TextRenderer.MeasureText(Convert.ToString(v.Cells[tree].Value), view.Font).Width + 6)));
+                // where Mono's current-cell move reads a row before the first. Mono's view widens the column only at its next layout.
+                if (tree >= 0 && view.Rows.Count > 0)
+                {
+                    var column = view.Columns[tree];
+                    column.MinimumWidth = Math.Max(2, Math.Min(view.ClientSize.Width - SystemInformation.VerticalScrollBarWidth, view.Rows.Cast<DataGridViewRow>().Max(v => v.Cells[tree].Style.Padding.Left + TextRenderer.MeasureText(Convert.ToString(v.Cells[tree].Value), view.Font).Width + 6)));
+                    column.Width = Math.Max(column.Width, column.MinimumWidth);
+                }
                 if (primary.EnableCellMerging) ShowMerges();
                 view.ClearSelection();
                 foreach (var r in selected) if (r.ViewRow != null && r.ViewRow.DataGridView == view) r.ViewRow.Selected = true;
                 if (current != null && current.View != null && current.View.Visible) view.CurrentCell = current.View;
-                if (offset > 0) view.ScrollTo(offset);
+                // The row that was at the top stays there (or the nearest row shown above it, where it was hidden).
+                while (top != null && !((top as GridRow)?.ViewRow?.DataGridView == view)) top = top.Parent;
+                view.ScrollTo(top == null ? 0 : view.Top(((GridRow)top).ViewRow.Index));
             }
             finally { syncing = false; }
         }
@@ -569,12 +606,19 @@ namespace DevComponents.DotNetBar.SuperGrid
         }
         static string Value(GridRow r, int column) { return column < r.Cells.Count ? Convert.ToString(r.Cells[column].Value) : ""; }
 
-        static IEnumerable<GridRow> VisibleRows(GridContainer c, int depth)
+        /// <summary>The rows shown, in order; a nested panel whose column header is shown comes before its rows.</summary>
+        static IEnumerable<GridElement> VisibleRows(GridContainer c, int depth)
         {
             foreach (var e in c.Rows)
             {
                 var nested = e as GridPanel;
-                if (nested != null) { if (nested.Visible && nested.Expanded) foreach (var child in VisibleRows(nested, depth + 1)) yield return child; else Detach(nested); continue; }
+                if (nested != null)
+                {
+                    if (!nested.Visible || !nested.Expanded) { Detach(nested); continue; }
+                    if (nested.ColumnHeader.Visible) yield return nested;
+                    foreach (var child in VisibleRows(nested, depth + 1)) yield return child;
+                    continue;
+                }
                 var r = e as GridRow;
                 if (r == null || !r.Visible || r.IsDeleted) { if (r != null) r.ViewRow = null; continue; }
                 yield return r;
@@ -658,7 +702,17 @@ namespace DevComponents.DotNetBar.SuperGrid
         }
         internal void SelectRow(GridRow r, bool selected) { Sync(); if (r.ViewRow != null && r.ViewRow.DataGridView == view) r.ViewRow.Selected = selected; }
         internal void ClearSelection() { Sync(); view.ClearSelection(); }
-        internal void ShowRow(GridRow r) { Sync(); if (r.ViewRow != null && r.ViewRow.DataGridView == view && r.ViewRow.Visible) try { view.FirstDisplayedScrollingRowIndex = r.ViewRow.Index; } catch (InvalidOperationException) { } }
+        /// <summary>Scrolls the least that shows the whole row.</summary>
+        internal void ShowRow(GridRow r)
+        {
+            Sync();
+            if (r.ViewRow == null || r.ViewRow.DataGridView != view || !r.ViewRow.Visible) return;
+            int y = view.Top(r.ViewRow.Index), offset = view.VerticalScrollingOffset;
+            view.ScrollTo(y < offset ? y : Math.Max(offset, y + r.ViewRow.Height - view.RowsHeight));
+            ensured = r;
+        }
+        /// <summary>The row (or nested panel's header) at the top of the rows shown.</summary>
+        GridElement TopRow() { int y = 0; foreach (DataGridViewRow v in view.Rows) if (v.Visible && (y += v.Height) > view.VerticalScrollingOffset) return v.Tag as GridElement; return null; }
         /// <summary>cell is the active one (a click, a key or Activate); CellActivated is raised while the view may still be moving its
         /// current cell, so rows a handler changes (a tree collapsed) are shown after the move.</summary>
         void Activated(GridCell cell)

@@ -153,8 +153,8 @@ Public Class Asap3ChannelSyncTests
 
     ''' <summary>
     ''' Behind the key, with the profile's calibration over ASAP3 on (its settings box stays hidden): a client selects
-    ''' the device's map, reads its table through the look-up table telegrams from the ECU stand-in, and writes it back
-    ''' with one value changed, which lands in the ECU's memory.
+    ''' the device's map, reads its table through the look-up table telegrams from the ECU stand-in (the window's map grid
+    ''' shows it), and writes it back with one value changed, which lands in the ECU's memory.
     ''' </summary>
     <Fact>
     Public Sub TcpClientReadsAMapTableAndWritesOneValueBack()
@@ -208,6 +208,14 @@ Public Class Asap3ChannelSyncTests
                 Dim values() As Single = Enumerable.Range(0, n).Select(Function(i) FloatAt(got, 8 + 4 * i)).ToArray()
                 ' The Y breakpoints, the X breakpoints, minimum, maximum, increment, then the values row by row.
                 Assert.Equal(New Single() {1, 2, 10, 20, 30, 0, 255, 1, 11, 12, 13, 21, 22, 23}, values)
+                ' The window's map grid, the map's row opened with its +: the table read, a breakpoint or value a cell.
+                Asap3ChannelSync.AsapDataSync.RefreshAsapGrids()
+                Dim grid As DevComponents.DotNetBar.SuperGrid.SuperGridControl = DeviceSession.AppContext.GridReadCalibrations
+                grid.PrimaryGrid.Rows.Cast(Of DevComponents.DotNetBar.SuperGrid.GridRow)().Single().Expanded = True
+                grid.Refresh()
+                Dim shown() As String = grid.GridView.Rows.Cast(Of DataGridViewRow)().Select(Function(r) String.Join(" ", r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) CStr(c.Value))).Trim()).ToArray()
+                Assert.EndsWith("10 20 30", shown(1))
+                Assert.Equal(New String() {"1 11 12 13", "2 21 22 23"}, shown.Skip(2).Take(2))
                 values(12) = 42
                 Dim put() As Byte = Exchange(client, Asap3Shared.PUT_LOOK_UP_TABLE, map, Word(n), values.SelectMany(Function(v) BitConverter.GetBytes(v).Reverse()).ToArray())
                 Assert.Equal(0, put(4) * 256 + put(5))
