@@ -357,7 +357,10 @@ namespace DevComponents.DotNetBar.SuperGrid
                 const BindingFlags inner = BindingFlags.NonPublic | BindingFlags.Instance;
                 var follow = typeof(DataGridView).GetMethod("OnVScrollBarScroll", inner);
                 if (follow == null) return;
+                bool across = HorizontalScrollBar.Visible, down = VerticalScrollBar.Visible;
                 typeof(DataGridView).GetMethod("RefreshScrollBars", inner)?.Invoke(this, null);
+                // A bar shown or hidden here is placed only by the view's layout.
+                if (across != HorizontalScrollBar.Visible || down != VerticalScrollBar.Visible) PerformLayout();
                 var bar = VerticalScrollBar;
                 offset = Math.Max(0, Math.Min(offset, Top(Rows.Count) - RowsHeight));
                 bar.Value = Math.Max(bar.Minimum, Math.Min(offset, bar.Maximum));
