@@ -87,12 +87,7 @@ Module PrintModule
                         Exit For
                     End If
                     Dim row As Integer = Math.Min(2, UBound(item.riga))
-                    ' A checksum (type 10) is stored as its number, with no scaling (as TalvaLor writes it).
-                    If item.tipo = 10 Then
-                        values.Add(CStr(raw))
-                    Else
-                        values.Add(StringModule.FORMATTA_VALORE(item.riga(row).Scaling.Bintoing_X(raw, item.BytesSingolaVar, item.Signed), item.riga(row).Format))
-                    End If
+                    values.Add(App.Calibration.CalibrationGridHelper.PackedValueText(item, row, raw))
                 Next
                 AddLine(line & String.Join(" ", values))
             Next

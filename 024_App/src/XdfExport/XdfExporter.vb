@@ -27,12 +27,7 @@ Module XdfExporter
             For v As Integer = first To last
                 Dim raw As ULong = 0
                 App.Calibration.CalibrationGridHelper.ReadPackedValue(calIndex, item, CInt(item.byte_inizio.QByte) + v * size, .Devicename, .IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), raw, False)
-                ' A checksum (type 10) is stored as its number, with no scaling (as the report prints it).
-                If item.tipo = 10 Then
-                    values.Add(CStr(raw))
-                Else
-                    values.Add(StringModule.FORMATTA_VALORE(item.riga(row).Scaling.Bintoing_X(raw, item.BytesSingolaVar, item.Signed), item.riga(row).Format).Replace(",", "."))
-                End If
+                values.Add(App.Calibration.CalibrationGridHelper.PackedValueText(item, row, raw).Replace(",", "."))
             Next
         End With
         Return values

@@ -119,6 +119,12 @@ Partial Module CalibrationGridHelper
 
 
     End Function
+    ''' <summary>A value ReadPackedValue read, as text: scaled by the object's row row, in that row's format; a checksum
+    ''' (type 10), which has no scaling, as its stored number (as TalvaLor writes it).</summary>
+    Public Function PackedValueText(ByVal descriptor As CalneZa.OggettoDescrittoreClass, ByVal row As Integer, ByVal raw As ULong) As String
+        If descriptor.tipo = 10 Then Return CStr(raw)
+        Return StringModule.FORMATTA_VALORE(descriptor.riga(row).Scaling.Bintoing_X(raw, descriptor.BytesSingolaVar, descriptor.Signed), descriptor.riga(row).Format)
+    End Function
     Public Function ReadRangeAsText(ByVal calIndex As Integer, _
                                ByVal startAddress As Long, _
                                ByVal length As Long, _
