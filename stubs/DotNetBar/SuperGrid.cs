@@ -338,6 +338,9 @@ namespace DevComponents.DotNetBar.SuperGrid
         sealed class ShownGrid : DataGridView
         {
             internal bool Rebinding;
+            /// <summary>A scroll bar that Mono's view shows or hides (at a scroll, or as it paints once its columns or rows changed) is placed
+            /// only by the view's layout, which Mono leaves to its next resize: the bar stood at its own default place, over the column headers.</summary>
+            internal ShownGrid() { HorizontalScrollBar.VisibleChanged += (s, e) => PerformLayout(); VerticalScrollBar.VisibleChanged += (s, e) => PerformLayout(); }
             protected override void OnHandleCreated(EventArgs e) { Rebinding = true; try { base.OnHandleCreated(e); } finally { Rebinding = false; } }
             protected override void OnBindingContextChanged(EventArgs e) { Rebinding = true; try { base.OnBindingContextChanged(e); } finally { Rebinding = false; } }
             /// <summary>A press on a tree row's toggle expands or collapses it; the press, its click and double click choose nothing.</summary>
@@ -357,10 +360,7 @@ namespace DevComponents.DotNetBar.SuperGrid
                 const BindingFlags inner = BindingFlags.NonPublic | BindingFlags.Instance;
                 var follow = typeof(DataGridView).GetMethod("OnVScrollBarScroll", inner);
                 if (follow == null) return;
-                bool across = HorizontalScrollBar.Visible, down = VerticalScrollBar.Visible;
                 typeof(DataGridView).GetMethod("RefreshScrollBars", inner)?.Invoke(this, null);
-                // A bar shown or hidden here is placed only by the view's layout.
-                if (across != HorizontalScrollBar.Visible || down != VerticalScrollBar.Visible) PerformLayout();
                 var bar = VerticalScrollBar;
                 offset = Math.Max(0, Math.Min(offset, Top(Rows.Count) - RowsHeight));
                 bar.Value = Math.Max(bar.Minimum, Math.Min(offset, bar.Maximum));
