@@ -306,6 +306,8 @@ Public Class ZenteVexTests
 
         Dim send As ZenteVex.frmTrasTable = OpenPage(Of ZenteVex.frmTrasTable)("transmitmainmapmenu", "MAPS")
         Assert.Equal("MAP.TAB", CStr(send.MainCalibrationList.Rows(0).Cells(1).Value))
+        ' The firmware group's caption, as the page puts it (lang/ZenteVex.SDBX, frmTrasTable TEXT2).
+        Assert.Equal("Firmware", send.GroupBoxFirmware.Text)
         Assert.False(send.SendMainCalibration.Enabled)
         DongleStartup.CommandFlags.CanSendCalibration = True
         DongleStartup.CommandFlags.TableCmdAllowed = True
