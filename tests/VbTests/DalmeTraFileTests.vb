@@ -52,6 +52,45 @@ Public Class DalmeTraFileTests
     End Sub
 
     <Fact>
+    Public Sub AnSRecordOfADeviceWithTwoAreasOpensTheAreaChosenInTheTitledList()
+        DalmeTraDevice.UseCalibrationDevice()
+        File.WriteAllText("MAP.TAB", "1 2 3 4 5 6 7 8 9 10 11 12 13" & vbCrLf)
+        DalmeTraDevice.Opened("MAP.TAB")
+        Dim cancelled As Boolean
+        Assert.Equal({}, DalmeTraDevice.Answered(Sub() App.Calibration.CalibrationGridHelper.SaveCalibrationTableToFile(0, Path.GetFullPath("TWO.S19"), False, cancelled)))
+        ' A second area of the main calibration, at 0x2000: the S-record's area is asked in a list.
+        Dim device As New DataSet
+        Dim deviceFile As String = Path.Combine("DEVICE", "ENGINE.DEV", "ENGINE.XML")
+        device.ReadXml(deviceFile)
+        Dim second As DataRow = device.Tables("MemoryMap").Rows.Add(device.Tables("MemoryMap").Rows(0).ItemArray)
+        second("Counter") = 1
+        second("SRecordStartAddress") = "0x2000"
+        device.WriteXml(deviceFile, XmlWriteMode.WriteSchema)
+        File.SetLastWriteTime(deviceFile, New Date(2026, 1, 1).AddSeconds(4))
+        Dim shown As String() = {}
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms
+                                       If TypeOf f Is CalneZa.FrmListaStringhePlain Then
+                                           ' Its title and column headers, then OK on the first area.
+                                           shown = {f.Text}.Concat(CType(f.Controls("Lista"), DataGridView).Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.HeaderText)).ToArray()
+                                           CType(f.Controls.Find("OK", True)(0), Button).PerformClick()
+                                           Exit For
+                                       End If
+                                   Next
+                               End Sub
+        timer.Start()
+        Dim opened As Byte()
+        Try
+            opened = DalmeTraDevice.Opened("TWO.S19")
+        Finally
+            timer.Dispose()
+        End Try
+        Assert.Equal({"Scegliere l'area della calibrazione da leggere", "N.", "Descrizione", "Indirizzo iniziale", "Indirizzo finale", "Lunghezza da"}, shown)
+        Assert.Equal(Enumerable.Range(1, 13).Select(Function(b) CByte(b)).ToArray(), opened.Take(13).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub AChecksumThatDoesNotMatchIsReportedAndSavingWritesTheRightOne()
         DalmeTraDevice.UseCalibrationDevice(checksum:=True)
         ' XOR of the words 0x0201 ... 0x0B07 is 0x0505; the file holds 0.
