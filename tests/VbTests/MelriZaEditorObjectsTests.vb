@@ -263,6 +263,33 @@ Public Class MelriZaEditorObjectsTests
     End Sub
 
     <Fact>
+    Public Sub PropertiesWindowNamesItsPagesAndRowsWithTheShippedTexts()
+        ' The shipped texts (the data folder's lang\MelriZa.SDBX), read as the start reads them.
+        Directory.CreateDirectory("lang")
+        File.Copy(Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "lang", "MelriZa.SDBX"), Path.Combine("lang", "MelriZa.SDBX"))
+        CalneZa.EvneZa.CaricaFileMenu("MelriZa", AppContext.AppContext.LanguageData)
+        Try
+            Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+            Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+            AddThroughPicker(page, "WINEDITOR_POPUP_MEASURE", Sub(picker) TickChannel(picker, "RPM"))
+            MelriZaCommonModule.FormStates(slot).Modifica_Abilitata = True
+            page.HandlePopupCommand("WINEDITOR_POPUP_PROPERTIES")
+            Dim properties As MelriZa.frmProperties = AppContext.AppContext.PropertyController
+            Assert.True(properties.Visible)
+            ' The measure's pages (general, scaling, look, command, slider) and every row shown: words, not empty nor an ID such as TXT70.
+            Assert.Equal(5, properties.Prop.TabPages.Count)
+            For Each tab As TabPage In properties.Prop.TabPages
+                Assert.Matches("[a-z]", tab.Text)
+                For Each row As DataGridViewRow In tab.Controls.OfType(Of DataGridView)().Single().Rows
+                    If row.Visible Then Assert.Matches("[a-z]", CStr(row.HeaderCell.Value))
+                Next
+            Next
+        Finally
+            AppContext.AppContext.LanguageData.Reset()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub StripChartDrawsThePolledChannelOverTime()
         Dim measure As TalvaLor.CtrlWinClass = Assert.Single(PageOnLine("WINEDITOR_POPUP_MEASURE"))
         ' The popup's strip chart item on the page.
