@@ -4,7 +4,8 @@ Imports Xunit
 
 ' The device editor's window (IxdeLio2.exe, opened in this process as IxdeLioEditorSaveTests opens it): the general
 ' page's CAN ids (the extended id built in frmBits, the multi-device id list), the interface page's colours and the
-' memory download's page, each edited as a user edits it, saved, and read back from the device file.
+' memory download's page, each edited as a user edits it, saved, and read back from the device file; and the pages'
+' names, read from the lang file.
 <CollectionDefinition("IxdeLioEditorPages", DisableParallelization:=True)>
 Public Class IxdeLioEditorPagesCollection
 End Class
@@ -157,5 +158,25 @@ Public Class IxdeLioEditorPagesTests
         Assert.Equal(Color.White, size.BackColor)
         Dim address As DataRow = Save(window, "DUMP").Tables("TabDownloadAddresses").Rows.Cast(Of DataRow).Single()
         Assert.Equal({"Calibration", "CAL", "0x4000", "256", "8192"}, {address("Description"), address("Type"), address("XA_StartAddress"), address("Size"), address("MaxDownloadBuffer")})
+    End Sub
+
+    <Fact>
+    Public Sub TheGeneralPagesGroupsAndTheChannelsBarsRowsShowTheirNames()
+        Assert.Equal(0, data.Run("/CREATE NAMES 3"))
+        Dim window As Form = editor.OpenWindow("NAMES")
+        ' The general page's groups take their texts from lang/IxdeLio.SDBX over the designer's placeholders.
+        For Each group As String() In {({"GroupDesc", "des"}), ({"ByteOrderGroup", "bog"}), ({"CommunicationGroup", "CP"})}
+            Dim text As String = CType(Member(window, group(0)), Control).Text
+            Assert.NotEqual(group(1), text)
+            Assert.NotEqual("", text)
+        Next
+        ' Channels: each row of the bar beside the grid has its name (the read button's row has none of its own).
+        CType(Member(window, "MainTabs"), TabControl).SelectedTab = CType(Member(window, "TabPageChannels"), TabPage)
+        Application.DoEvents()
+        Dim channels As Object = window.GetType().Assembly.GetType("IxdeLio.EditorPages").GetMethod("GetChannelsControl", BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)
+        Dim rows As List(Of DataGridViewRow) = CType(Member(Member(channels, "ChannelsBar"), "propertyGrid"), DataGridView).Rows.Cast(Of DataGridViewRow).Where(Function(r) r.Visible AndAlso r.Tag.ToString() <> "COMMAND").ToList()
+        Assert.True(rows.Count > 20)
+        Assert.All(rows, Sub(r) Assert.NotEqual("", CStr(r.Cells(0).Value)))
+        Save(window, "NAMES")
     End Sub
 End Class
