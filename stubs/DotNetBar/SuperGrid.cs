@@ -541,6 +541,8 @@ namespace DevComponents.DotNetBar.SuperGrid
                         view.Columns.Add(col);
                     }
                     while (view.Columns.Count < width) view.Columns.Add(new DataGridViewTextBoxColumn { SortMode = DataGridViewColumnSortMode.NotSortable, AutoSizeMode = DataGridViewAutoSizeColumnMode.AllCells });
+                    // A header of several lines (a strip chart's "Automatic" / "minimum") shows them all.
+                    view.ColumnHeadersHeight = Math.Max(view.ColumnHeadersHeight, primary.Columns.Select(c => TextRenderer.MeasureText(c.HeaderText ?? "", view.Font).Height + 8).DefaultIfEmpty(0).Max());
                 }
                 int tree = TreeColumn();
                 view.Rows.Clear();
