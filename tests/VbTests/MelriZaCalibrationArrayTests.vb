@@ -20,6 +20,7 @@ Public Class MelriZaCalibrationArrayTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         ApplicationRuntime.PollingModule.StopCommunication()
+        AppContext.AppContext.LanguageData.Reset()
         MelriZaDisplayTests.ClosePages()
         Environment.CurrentDirectory = Path.GetDirectoryName(folder)
     End Sub
@@ -39,6 +40,8 @@ Public Class MelriZaCalibrationArrayTests
         AppContext.AppContext.DeviceCatalog.LoadDeviceList(Nothing, Nothing, AppContext.AppContext.AlterDeviceMode, "TEST", False, False, False)
         MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
         MelriZaCommonModule.ControlCache.Clear()
+        ' The shipped texts, read as the start reads them.
+        AppContext.AppContext.LanguageData.ReadXml(Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "lang", "MelriZa.SDBX"))
         ' The ECU: its static table at &H3000 (the start at address 0); the calibration table: K1,
         ' the breakpoints 10 20 30 and 1 2, the values 1 to 6.
         Using image As New FileStream(Path.Combine(Path.GetTempPath(), "EcbClientDLL-ecu.img"), FileMode.OpenOrCreate, FileAccess.Write, FileShare.ReadWrite)
@@ -97,6 +100,8 @@ Public Class MelriZaCalibrationArrayTests
         ' The grid: the first break points over the columns, the second ones on the rows.
         Assert.Equal({"10", "20", "30"}, editor.Grid_New.Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.HeaderText).ToArray())
         Assert.Equal({"1", "2", "3", "4", "5", "6"}, editor.Grid_New.Rows.Cast(Of DataGridViewRow).SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell).Select(Function(c) CStr(c.Value))).ToArray())
+        ' Its tool bar and 2D chart menu read their texts from lang/MelriZa.SDBX: none shows its ID.
+        Assert.DoesNotContain(editor.ToolStripVettore.Items.Cast(Of ToolStripItem).Concat(editor.MenuStrip2d.Items.Cast(Of ToolStripItem)), Function(i) i.Text = i.Name OrElse i.ToolTipText = i.Name)
 
         ' The 3D view from its toolbar button: a 3 x 2 surface of the values, on the opened pane.
         ' (the click on the button as the tool strip reports it: Mono's PerformClick reports none)
