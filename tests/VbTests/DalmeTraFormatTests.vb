@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Text.RegularExpressions
 Imports Xunit
 
 ' The calibration editor's (024) other formats: Intel HEX out, and CDF-X and ECSX out and imported back.
@@ -67,6 +68,25 @@ Public Class DalmeTraFormatTests
         File.WriteAllText("IN.ECSX", text.Replace("<Values>11;12;13</Values>", "<Values>11;12;99</Values>").Replace("<Values>3;4;5</Values>", "<Values>1;4;5</Values>").Replace("<Var_Value>513</Var_Value>", "<Var_Value>1000</Var_Value>"))
         AppState.CalibrationGlobals.CalibrationMenus(0).ImportValues(TalvaLor.Calibration.KeyFieldEnum.FactoryName, "|ECSX|", Path.GetFullPath("IN.ECSX"))
         Assert.Equal(New Byte() {&HE8, 3, 1, 4, 5, 6, 7, 8, 9, 10, 11, 12, 99}, AppState.CalibrationGlobals.Calibrations(0).Tabella_array_0based.Take(13).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub ThePrintWindowsXmlOptionWritesTheXmlAndItsPageThroughTheShippedTemplate()
+        DalmeTraDevice.UseCalibrationDevice()
+        File.WriteAllText("MAP.TAB", "1 2 3 4 5 6 7 8 9 10 11 12 13 14 15 16" & vbCrLf)
+        DalmeTraDevice.Opened("MAP.TAB")
+        File.Delete("DEFAULT.html")
+        ' The window with its default template (templates\DEFAULT.XSLT), XML option, start button.
+        Using form As New PrintSetup.PrintSetupForm
+            form.Show()
+            form._Option1_2.Checked = True
+            Assert.Equal({}, DalmeTraDevice.Answered(Sub() form.PrintData.PerformClick()))
+        End Using
+        Assert.Contains("<Values>11;12;13</Values>", File.ReadAllText("DEFAULT.XML"))
+        ' K1 (0x0201) and the map: its breakpoints 3 4 5 over its rows 6 and 7, each cell its own.
+        Dim page As String = Regex.Replace(File.ReadAllText("DEFAULT.html"), ">\s+<", "><")
+        Assert.Contains("<td>K1</td><td>K1</td><td>K1</td><td></td><td>513</td>", page)
+        Assert.Contains("<th></th><td>3</td><td>4</td><td>5</td></tr><tr><th>6</th><td>8</td><td>9</td><td>10</td></tr><tr><th>7</th><td>11</td><td>12</td><td>13</td>", page)
     End Sub
 
     <Fact>

@@ -23,6 +23,7 @@ Public Class DalmeTraStart
             If Not links.Any(Function(l) file.StartsWith(l)) Then System.IO.File.Copy(file, file.Replace(source, DataDir))
         Next
         Process.Start("ln", "-s USER """ & Path.Combine(DataDir, "User") & """").WaitForExit()
+        Process.Start("ln", "-s Templates """ & Path.Combine(DataDir, "templates") & """").WaitForExit()
         Environment.CurrentDirectory = DataDir
         RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", ".")
         CalibrationEditor.ApplicationModule.SettingsDataSet = New DataSet
