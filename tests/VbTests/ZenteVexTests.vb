@@ -209,6 +209,10 @@ Public Class ZenteVexTests
         flash.ItemArray = device.Tables("MemoryMap").Rows(0).ItemArray
         flash("ID") = "BIN" : flash("ToDeviceVia") = 2 : flash("CalibrationType") = 0 : flash("Counter") = 2 : flash("FlashCodeStart") = &H8000 : flash("FlashCodeSize") = 4096
         device.Tables("MemoryMap").Rows.Add(flash)
+        Dim setup As DataRow = device.Tables("MemoryMap").NewRow()
+        setup.ItemArray = device.Tables("MemoryMap").Rows(0).ItemArray
+        setup("ID") = "ECF" : setup("CalibrationType") = 3
+        device.Tables("MemoryMap").Rows.Add(setup)
         device.WriteXml(Path.Combine(start.DataDir, "DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
         File.Delete(Path.Combine(start.DataDir, "DEVICE", "Device.DLIX"))
         File.Delete(Path.Combine(start.DataDir, "DEVICE", "Devices.xml"))
@@ -335,6 +339,27 @@ Public Class ZenteVexTests
         Directory.CreateDirectory(Path.Combine(start.DataDir, "MAPS"))
         Dim receive As ZenteVex.frmReceive = OpenPage(Of ZenteVex.frmReceive)("receivemainmapmenu", "MAPS")
         Assert.Equal({"Errore di comunicazione: La centralina non fornisce la tabella statica."}, Answered(Sub() receive.ReceiveCommand.PerformClick(), "", ""))
+    End Sub
+
+    ''' <summary>
+    ''' With setup maps on (the profile's SetupMap Enabled) the programming page lists a folder's setup map and, none chosen
+    ''' before, selects its first as it opens.
+    ''' </summary>
+    <Fact>
+    Public Sub ProgrammingPageSelectsTheFirstSetupMapWhenNoneWasChosen()
+        CreateDevice()
+        Directory.CreateDirectory(Path.Combine(start.DataDir, "SETUPS"))
+        File.WriteAllText(Path.Combine(start.DataDir, "SETUPS", "S1.ECF"), "1 2 3")
+        ' The folder chosen on the page, then setup maps switched on and the page opened again on that folder.
+        OpenPage(Of Control)("programmenu", "SETUPS")
+        PriteVia.StartupModule.SetupMapEnabled = 1
+        Try
+            Dim send As ZenteVex.frmTrasTable = OpenPage(Of ZenteVex.frmTrasTable)("programmenu", "SETUPS")
+            Assert.Equal("S1.ECF", CStr(send.SetupCalibrationList.Tag))
+            Assert.True(send.SetupCalibrationList.Rows(0).Selected)
+        Finally
+            PriteVia.StartupModule.SetupMapEnabled = 0
+        End Try
     End Sub
 
     ''' <summary>

@@ -292,7 +292,7 @@ Partial Public Class frmTrasTable
             If Me.SetupCalibrationList.Rows.Count > 0 Then
                 CodiceTabella = 0
                 Me.SetupCalibrationList.Tag = CStr(Me.SetupCalibrationList.Rows(CodiceTabella).Cells(1).Value)
-                CalneZa.MessageModule.MessageBoxHelper.SelectRowByValue(Me.SetupCalibrationList, ListaSetupTabSel, 1, CodiceTabella)
+                CalneZa.MessageModule.MessageBoxHelper.SelectRowByValue(Me.SetupCalibrationList, Me.SetupCalibrationList.Tag, 1, CodiceTabella)
                 Me.SetupCalibrationList.Rows(CodiceTabella).Selected = False
                 Me.SetupCalibrationList.Rows(CodiceTabella).Selected = True
             End If
