@@ -16,6 +16,10 @@ Public Class MelriZaEditorObjectsTests
         Environment.CurrentDirectory = folder
         AppContext.AppContext.ExportDataWindowEnabled = True
         MelriZaCommonModule.OperatorName = "L1"
+        ' The shipped texts (the data folder's lang\MelriZa.SDBX), read as the start reads them.
+        Directory.CreateDirectory("lang")
+        File.Copy(Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "lang", "MelriZa.SDBX"), Path.Combine("lang", "MelriZa.SDBX"))
+        CalneZa.EvneZa.CaricaFileMenu("MelriZa", AppContext.AppContext.LanguageData)
         ' The calibration editor's test device (K1, map M1) with two channels: RPM (a measure,
         ' static table entry 0) and POT (writable, entry 1).
         Directory.CreateDirectory("Templates")
@@ -40,6 +44,7 @@ Public Class MelriZaEditorObjectsTests
     Public Sub Dispose() Implements IDisposable.Dispose
         ApplicationRuntime.PollingModule.StopCommunication()
         MelriZaDisplayTests.ClosePages()
+        AppContext.AppContext.LanguageData.Reset()
         Environment.CurrentDirectory = Path.GetDirectoryName(folder)
     End Sub
 
@@ -86,19 +91,14 @@ Public Class MelriZaEditorObjectsTests
             page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, 43 + 120 * Array.IndexOf(adds, add), 21, 0))
             AddThroughPicker(page, add, Sub(picker) TickChannel(picker, If(add = "WINEDITOR_POPUP_POT", "POT", "RPM")))
         Next
-        page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
-        Dim saved As String = MelriZaCommonModule.FormStates(slot).Databasepath & "\PAGE.WDBX"
-        page.Modified = False
-        page.OnFormClosing(Nothing, New FormClosingEventArgs(CloseReason.UserClosing, False))
-        MelriZaCommonModule.ControlCache.Clear()
-        MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
-        ApplicationRuntime.PollingModule.ConnectToServer(AppContext.AppContext.Devices(0))
-        MelriZaCommonModule.IsGridVisible = AppContext.AppContext.Devices(0).Connected
-        Assert.True(MelriZaCommonModule.IsGridVisible)
-        Dim opened As Integer = CalibrationTools.OpenDeviceWindow(saved, True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, "")
+        Dim made As List(Of TalvaLor.CtrlWinClass) = SavedAndOpenedAgain(slot, Sub()
+                                                                                  ApplicationRuntime.PollingModule.ConnectToServer(AppContext.AppContext.Devices(0))
+                                                                                  MelriZaCommonModule.IsGridVisible = AppContext.AppContext.Devices(0).Connected
+                                                                                  Assert.True(MelriZaCommonModule.IsGridVisible)
+                                                                              End Sub)
         CalibrationTools.RefreshUpdatableState()
         ApplicationRuntime.PollingModule.RefreshEnabledDeviceTables()
-        Return MelriZaCommonModule.ControlCache(opened).Values.OrderBy(Function(c) c.tipo).ToList()
+        Return made
     End Function
 
     ' The program's own poll ticks (the main window's timer, 20 ms apart), until the condition holds.
@@ -147,17 +147,8 @@ Public Class MelriZaEditorObjectsTests
                                                                 End Sub)
         Dim made As List(Of TalvaLor.CtrlWinClass) = MelriZaCommonModule.ControlCache(slot).Values.OrderBy(Function(c) c.tipo).ToList()
         Assert.Equal({6S, 11S}, made.Select(Function(c) c.tipo).ToArray())
-        page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
-        Dim saved As String = MelriZaCommonModule.FormStates(slot).Databasepath & "\PAGE.WDBX"
-
         ' The program started again, with no page open.
-        page.Modified = False
-        page.OnFormClosing(Nothing, New FormClosingEventArgs(CloseReason.UserClosing, False))
-        MelriZaCommonModule.ControlCache.Clear()
-        MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
-        Dim opened As Integer = CalibrationTools.OpenDeviceWindow(saved, True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, "")
-        Assert.True(opened >= 0)
-        Dim back As List(Of TalvaLor.CtrlWinClass) = MelriZaCommonModule.ControlCache(opened).Values.OrderBy(Function(c) c.tipo).ToList()
+        Dim back As List(Of TalvaLor.CtrlWinClass) = SavedAndOpenedAgain(slot)
         Assert.Equal({6S, 11S}, back.Select(Function(c) c.tipo).ToArray())
         ' The pot on the POT channel (static table entry 1), the memory value at its address.
         Assert.Equal(1, back(0).VarAddressAndSize.VarSource.StaticTableIndex)
@@ -192,15 +183,34 @@ Public Class MelriZaEditorObjectsTests
     <Fact>
     Public Sub LedLightsOnlyOutsideItsThresholds()
         Dim led As TalvaLor.CtrlWinClass = Assert.Single(PageOnLine("WINEDITOR_POPUP_LED"))
-        ' The thresholds as the properties window sets them (0 and 100); a new LED's are 0 and 0, so it never lights.
-        led.LedLimMinIng = 0
-        led.LedLimMaxIng = 100
+        ' Its properties window (a new LED's thresholds are 0 and 0, so it never lights): comparison
+        ' item 1 (lit outside low .. high), low 10, high 100, bit 3 in their rows, Apply.
+        Dim properties As MelriZa.frmProperties = OpenProperties(led)
+        Dim rows As DataGridViewRowCollection = Grid(properties, "_ledGrid").Rows
+        rows(1).Cells(0).Value = CType(rows(1).Cells(0), DataGridViewComboBoxCell).Items(1).ToString
+        rows(3).Cells(0).Value = "10" : rows(5).Cells(0).Value = "100" : rows(7).Cells(0).Value = "3"
+        properties.Apply_gen(True)
+        Assert.Equal({10.0, 100.0}, {led.LedLimMinIng, led.LedLimMaxIng})
+        Assert.Equal("3", CStr(rows(7).Cells(0).Value))
         Poll(Function() led.RisultatoUltimaLettura)
         Assert.False(led.LedCondition)
         ' RPM at 200.
         MelriZaPollingTests.WriteEcuMemory(&H2000, {200})
         Poll(Function() led.LedCondition)
         Assert.True(led.LedCondition)
+    End Sub
+
+    <Fact>
+    Public Sub PotLimitsAndDefaultTypedInThePropertiesWindowAreSaved()
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        AddThroughPicker(MelriZaCommonModule.ItemControllers(slot), "WINEDITOR_POPUP_POT", Sub(picker) TickChannel(picker, "POT"))
+        ' The pot page's min (row 3), max (5) and default (7), Apply.
+        Dim properties As MelriZa.frmProperties = OpenProperties(Assert.Single(MelriZaCommonModule.ControlCache(slot).Values))
+        Dim rows As DataGridViewRowCollection = Grid(properties, "_potGrid").Rows
+        rows(3).Cells(0).Value = "5" : rows(5).Cells(0).Value = "200" : rows(7).Cells(0).Value = "50"
+        properties.Apply_gen(True)
+        Dim pot As TalvaLor.CtrlWinClass = Assert.Single(SavedAndOpenedAgain(slot))
+        Assert.Equal({5UL, 200UL, 50UL}, {pot.PotLimMinCustom_NOT_scaled, pot.PotLimMaxCustom_NOT_scaled, pot.CustomDatoDefaultInBinario_positivo})
     End Sub
 
     <Fact>
@@ -235,58 +245,36 @@ Public Class MelriZaEditorObjectsTests
     <Fact>
     Public Sub TitleAndFormatChangedInThePropertiesWindowAreKept()
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
-        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
-        AddThroughPicker(page, "WINEDITOR_POPUP_MEASURE", Sub(picker) TickChannel(picker, "RPM"))
-        ' Edit mode, which the interface permission key grants (refused by the stand-in), then the
-        ' popup's Properties on the measure just added (it is selected).
-        MelriZaCommonModule.FormStates(slot).Modifica_Abilitata = True
-        page.HandlePopupCommand("WINEDITOR_POPUP_PROPERTIES")
-        Dim properties As MelriZa.frmProperties = AppContext.AppContext.PropertyController
-        Assert.True(properties.Visible)
+        AddThroughPicker(MelriZaCommonModule.ItemControllers(slot), "WINEDITOR_POPUP_MEASURE", Sub(picker) TickChannel(picker, "RPM"))
+        Dim properties As MelriZa.frmProperties = OpenProperties(Assert.Single(MelriZaCommonModule.ControlCache(slot).Values))
         ' The title typed in its row (8) of the main settings grid, the format in its row (12) of
-        ' the scaling grid, then Apply.
+        ' the scaling grid, the command page's shortcut key (row 4) its third item and its size
+        ' (row 5) 40, then Apply.
         Grid(properties, "_mainGrid").Rows(8).Cells(0).Value = "SPEED"
         Grid(properties, "_scalingGrid").Rows(12).Cells(0).Value = "0.0"
+        Dim command As DataGridViewRowCollection = Grid(properties, "_commandGrid").Rows
+        command(4).Cells(0).Value = CType(command(4).Cells(0), DataGridViewComboBoxCell).Items(2).ToString
+        command(5).Cells(0).Value = "40"
         properties.Apply_gen(True)
         Dim measure As TalvaLor.CtrlWinClass = Assert.Single(MelriZaCommonModule.ControlCache(slot).Values)
-        Assert.Equal({"SPEED", "0.0"}, {measure.CustomTitle, measure.CustomFormat})
-
-        page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
-        Dim saved As String = MelriZaCommonModule.FormStates(slot).Databasepath & "\PAGE.WDBX"
-        page.Modified = False
-        page.OnFormClosing(Nothing, New FormClosingEventArgs(CloseReason.UserClosing, False))
-        MelriZaCommonModule.ControlCache.Clear()
-        MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
-        Dim opened As Integer = CalibrationTools.OpenDeviceWindow(saved, True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, "")
-        measure = Assert.Single(MelriZaCommonModule.ControlCache(opened).Values)
-        Assert.Equal({"SPEED", "0.0"}, {measure.CustomTitle, measure.CustomFormat})
+        Assert.Equal({"SPEED", "0.0", "2", "40"}, {measure.CustomTitle, measure.CustomFormat, CStr(measure.CommandShortCutIndex), CStr(measure.CommandSize)})
+        measure = Assert.Single(SavedAndOpenedAgain(slot))
+        Assert.Equal({"SPEED", "0.0", "2", "40"}, {measure.CustomTitle, measure.CustomFormat, CStr(measure.CommandShortCutIndex), CStr(measure.CommandSize)})
     End Sub
 
     <Fact>
     Public Sub PropertiesWindowNamesItsPagesAndRowsWithTheShippedTexts()
-        ' The shipped texts (the data folder's lang\MelriZa.SDBX), read as the start reads them.
-        Directory.CreateDirectory("lang")
-        File.Copy(Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "lang", "MelriZa.SDBX"), Path.Combine("lang", "MelriZa.SDBX"))
-        CalneZa.EvneZa.CaricaFileMenu("MelriZa", AppContext.AppContext.LanguageData)
-        Try
-            Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
-            Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
-            AddThroughPicker(page, "WINEDITOR_POPUP_MEASURE", Sub(picker) TickChannel(picker, "RPM"))
-            MelriZaCommonModule.FormStates(slot).Modifica_Abilitata = True
-            page.HandlePopupCommand("WINEDITOR_POPUP_PROPERTIES")
-            Dim properties As MelriZa.frmProperties = AppContext.AppContext.PropertyController
-            Assert.True(properties.Visible)
-            ' The measure's pages (general, scaling, look, command, slider) and every row shown: words, not empty nor an ID such as TXT70.
-            Assert.Equal(5, properties.Prop.TabPages.Count)
-            For Each tab As TabPage In properties.Prop.TabPages
-                Assert.Matches("[a-z]", tab.Text)
-                For Each row As DataGridViewRow In tab.Controls.OfType(Of DataGridView)().Single().Rows
-                    If row.Visible Then Assert.Matches("[a-z]", CStr(row.HeaderCell.Value))
-                Next
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        AddThroughPicker(MelriZaCommonModule.ItemControllers(slot), "WINEDITOR_POPUP_MEASURE", Sub(picker) TickChannel(picker, "RPM"))
+        Dim properties As MelriZa.frmProperties = OpenProperties(Assert.Single(MelriZaCommonModule.ControlCache(slot).Values))
+        ' The measure's pages (general, scaling, look, command, slider) and every row shown: words, not empty nor an ID such as TXT70.
+        Assert.Equal(5, properties.Prop.TabPages.Count)
+        For Each tab As TabPage In properties.Prop.TabPages
+            Assert.Matches("[a-z]", tab.Text)
+            For Each row As DataGridViewRow In tab.Controls.OfType(Of DataGridView)().Single().Rows
+                If row.Visible Then Assert.Matches("[a-z]", CStr(row.HeaderCell.Value))
             Next
-        Finally
-            AppContext.AppContext.LanguageData.Reset()
-        End Try
+        Next
     End Sub
 
     <Fact>
@@ -307,6 +295,33 @@ Public Class MelriZaEditorObjectsTests
         page.HandlePopupCommand("WINEDITOR_POPUP_SEND_TO_CHART")
         Assert.Equal(MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY, MelriZaCommonModule.FormStates(measure.windowindex).Sottomodalita_comunicazione)
     End Sub
+
+    ' The popup's Properties on that object, in edit mode, which the interface permission key
+    ' grants (refused by the stand-in).
+    Private Shared Function OpenProperties(ByVal item As TalvaLor.CtrlWinClass) As MelriZa.frmProperties
+        item.Selected = True
+        MelriZaCommonModule.FormStates(item.windowindex).Modifica_Abilitata = True
+        MelriZaCommonModule.ItemControllers(item.windowindex).HandlePopupCommand("WINEDITOR_POPUP_PROPERTIES")
+        Dim properties As MelriZa.frmProperties = AppContext.AppContext.PropertyController
+        Assert.True(properties.Visible)
+        Return properties
+    End Function
+
+    ' The page saved, closed and opened again, as the program started again (with what comes
+    ' first): its objects.
+    Private Shared Function SavedAndOpenedAgain(ByVal slot As Integer, Optional ByVal beforeOpening As Action = Nothing) As List(Of TalvaLor.CtrlWinClass)
+        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
+        Dim saved As String = MelriZaCommonModule.FormStates(slot).Databasepath & "\PAGE.WDBX"
+        page.Modified = False
+        page.OnFormClosing(Nothing, New FormClosingEventArgs(CloseReason.UserClosing, False))
+        MelriZaCommonModule.ControlCache.Clear()
+        MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
+        If beforeOpening IsNot Nothing Then beforeOpening()
+        Dim opened As Integer = CalibrationTools.OpenDeviceWindow(saved, True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, "")
+        Assert.True(opened >= 0)
+        Return MelriZaCommonModule.ControlCache(opened).Values.OrderBy(Function(c) c.tipo).ToList()
+    End Function
 
     Private Shared Function Grid(ByVal properties As MelriZa.frmProperties, ByVal name As String) As DataGridView
         Return CType(GetType(MelriZa.frmProperties).GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(properties), DataGridView)

@@ -21,7 +21,7 @@ Partial Public Class frmProperties
     ''' </summary>
     Dim column As Byte
     Dim tGriDDBs As CalneZa.DBDataGridView
-    Private Sub HandleFormLoad(b As Object, e As EventArgs)
+    Private Sub HandleFormLoad(b As Object, e As EventArgs) Handles Me.Load
         Dim fsize As Single
         Dim controllo As System.Type
         fsize = GetCustomFontSize(MelriZaCommonModule.ZoomFactor)

@@ -156,54 +156,54 @@ Partial Public Class frmProperties
             ' PAGINA SIMULATORE
             ' ------------------------------------------------------------------
 
-            _simulatorGrid.Rows(0).Cells(VarsColumn).Value = CType(_simulatorGrid.Rows(0).Cells(VarsColumn), DataGridViewComboBoxCell).Items(.PotSliderID - 1).ToString
-            _simulatorGrid.Rows(0).Visible = True
+            _potGrid.Rows(0).Cells(VarsColumn).Value = CType(_potGrid.Rows(0).Cells(VarsColumn), DataGridViewComboBoxCell).Items(.PotSliderID - 1).ToString
+            _potGrid.Rows(0).Visible = True
             ' Only 1 checks the box, for both the stock and the custom flag.
-            _simulatorGrid.Rows(8).Cells(VarsColumn).Value = (.DtbPotSpedDefaultSeDisab = 1)
-            _simulatorGrid.Rows(8).Visible = True
-            _simulatorGrid.Rows(9).Cells(VarsColumn).Value = (.CustomPotSpedDefaultSeDisab = 1)
-            _simulatorGrid.Rows(9).Visible = True
+            _potGrid.Rows(8).Cells(VarsColumn).Value = (.DtbPotSpedDefaultSeDisab = 1)
+            _potGrid.Rows(8).Visible = True
+            _potGrid.Rows(9).Cells(VarsColumn).Value = (.CustomPotSpedDefaultSeDisab = 1)
+            _potGrid.Rows(9).Visible = True
 
             ' The orientation is used directly as a zero-based item index, unlike the slider ID on
             ' row 0, which is reduced by 1.
-            _simulatorGrid.Rows(1).Cells(VarsColumn).Value = CType(_simulatorGrid.Rows(1).Cells(VarsColumn), DataGridViewComboBoxCell).Items(.PotSliderOrientation).ToString
-            _simulatorGrid.Rows(1).Visible = True
+            _potGrid.Rows(1).Cells(VarsColumn).Value = CType(_potGrid.Rows(1).Cells(VarsColumn), DataGridViewComboBoxCell).Items(.PotSliderOrientation).ToString
+            _potGrid.Rows(1).Visible = True
 
         End With
 
         ' This method gives rows 2 to 7 no value. It only makes them visible after this call.
         Visualizza_min_max_default_potenziometro(FormController.ActiveControl)
-        _simulatorGrid.Rows(2).Visible = True
-        _simulatorGrid.Rows(4).Visible = True
-        _simulatorGrid.Rows(3).Visible = True
-        _simulatorGrid.Rows(5).Visible = True
-        _simulatorGrid.Rows(6).Visible = True
-        _simulatorGrid.Rows(7).Visible = True
+        _potGrid.Rows(2).Visible = True
+        _potGrid.Rows(4).Visible = True
+        _potGrid.Rows(3).Visible = True
+        _potGrid.Rows(5).Visible = True
+        _potGrid.Rows(6).Visible = True
+        _potGrid.Rows(7).Visible = True
 
         With FormController.ActiveControl
 
-            _simulatorGrid.Rows(11).Cells(VarsColumn).Value = .StoreToCalibration1Enable
+            _potGrid.Rows(11).Cells(VarsColumn).Value = .StoreToCalibration1Enable
 
 
-            _simulatorGrid.Rows(11).Cells(VarsColumn).ToolTipText = AppContext.AppContext.LoadPhrase("frmProp", "TOOLTIP_STOREENABLE", Nothing)
+            _potGrid.Rows(11).Cells(VarsColumn).ToolTipText = AppContext.AppContext.LoadPhrase("frmProp", "TOOLTIP_STOREENABLE", Nothing)
             ' The store-enable flag is editable only while the store map is visible.
-            _simulatorGrid.Rows(11).Cells(VarsColumn).ReadOnly = Not (.StoreMapVisibility)
-            _simulatorGrid.Rows(11).Visible = True
+            _potGrid.Rows(11).Cells(VarsColumn).ReadOnly = Not (.StoreMapVisibility)
+            _potGrid.Rows(11).Visible = True
 
-            _simulatorGrid.Rows(10).Cells(VarsColumn).Value = .StoreMapVisibility
-            _simulatorGrid.Rows(10).Visible = True
-            _simulatorGrid.Rows(12).Cells(VarsColumn).Value = .StoreDescriptorName
-            _simulatorGrid.Rows(12).Visible = True
+            _potGrid.Rows(10).Cells(VarsColumn).Value = .StoreMapVisibility
+            _potGrid.Rows(10).Visible = True
+            _potGrid.Rows(12).Cells(VarsColumn).Value = .StoreDescriptorName
+            _potGrid.Rows(12).Visible = True
 
 
             ' A negative correction type falls back to the first item. Any other value must be a
             ' valid item index.
             If .CorrectionTypeDaDDBReadOnly < 0 Then
-                _simulatorGrid.Rows(13).Cells(VarsColumn).Value = CType(_simulatorGrid.Rows(13).Cells(VarsColumn), DataGridViewComboBoxCell).Items(0).ToString
+                _potGrid.Rows(13).Cells(VarsColumn).Value = CType(_potGrid.Rows(13).Cells(VarsColumn), DataGridViewComboBoxCell).Items(0).ToString
             Else
-                _simulatorGrid.Rows(13).Cells(VarsColumn).Value = CType(_simulatorGrid.Rows(13).Cells(VarsColumn), DataGridViewComboBoxCell).Items(.CorrectionTypeDaDDBReadOnly).ToString
+                _potGrid.Rows(13).Cells(VarsColumn).Value = CType(_potGrid.Rows(13).Cells(VarsColumn), DataGridViewComboBoxCell).Items(.CorrectionTypeDaDDBReadOnly).ToString
             End If
-            _simulatorGrid.Rows(13).Visible = True
+            _potGrid.Rows(13).Visible = True
 
 
         End With
@@ -221,8 +221,8 @@ Partial Public Class frmProperties
         _appearanceGrid.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells)
 
         ' PAGINA SIMULATORE
-        _simulatorGrid.AutoResizeRowHeadersWidth(DataGridViewRowHeadersWidthSizeMode.AutoSizeToAllHeaders)
-        _simulatorGrid.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells)
+        _potGrid.AutoResizeRowHeadersWidth(DataGridViewRowHeadersWidthSizeMode.AutoSizeToAllHeaders)
+        _potGrid.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells)
 
         ' This runs last, so any visibility it sets on the custom rows overrides the Visible =
         ' True assignments above.

@@ -192,27 +192,27 @@ Partial Public Class frmProperties
 
                 ' Val always takes "." as the decimal separator, whatever the culture. That is why
                 ' values written back use ".".
-                Dim valore As Double = Val(Me.dgwLimits.Rows(3).Cells(Me.ErrIndex).Value)
+                Dim valore As Double = Val(Me._potGrid.Rows(3).Cells(Me.ErrIndex).Value)
                 ' tolleranzadouble allows for rounding. With tolerance 0.001 and v1 = 0, an entry
                 ' of -0.0005 passes, while -0.002 is replaced by v1.
                 If (valore + tolleranzadouble) < v1 Then
-                    Me.dgwLimits.Rows(3).Cells(Me.ErrIndex).Value = NUM_to_STRINGA_decimali_significativi(v1, 10, ".")
+                    Me._potGrid.Rows(3).Cells(Me.ErrIndex).Value = NUM_to_STRINGA_decimali_significativi(v1, 10, ".")
                     GoTo hail
                 End If
-                Dim valoreMax As Double = Val(Me.dgwLimits.Rows(5).Cells(Me.ErrIndex).Value)
+                Dim valoreMax As Double = Val(Me._potGrid.Rows(5).Cells(Me.ErrIndex).Value)
                 If (valoreMax - tolleranzadouble) > v2 Then
-                    Me.dgwLimits.Rows(5).Cells(Me.ErrIndex).Value = NUM_to_STRINGA_decimali_significativi(v2, 10, ".")
+                    Me._potGrid.Rows(5).Cells(Me.ErrIndex).Value = NUM_to_STRINGA_decimali_significativi(v2, 10, ".")
                     GoTo hail
                 End If
                 ' The default is checked against the typed min and max, not v1 and v2. It is only
                 ' tested after both limits have passed.
-                Dim valoreDefault As Double = Val(Me.dgwLimits.Rows(7).Cells(Me.ErrIndex).Value)
+                Dim valoreDefault As Double = Val(Me._potGrid.Rows(7).Cells(Me.ErrIndex).Value)
                 If (valoreDefault + tolleranzadouble) < valore Then
-                    Me.dgwLimits.Rows(7).Cells(Me.ErrIndex).Value = NUM_to_STRINGA_decimali_significativi(v1, 10, ".")
+                    Me._potGrid.Rows(7).Cells(Me.ErrIndex).Value = NUM_to_STRINGA_decimali_significativi(v1, 10, ".")
                     GoTo hail
                 End If
                 If (valoreDefault - tolleranzadouble) > valoreMax Then
-                    Me.dgwLimits.Rows(7).Cells(Me.ErrIndex).Value = NUM_to_STRINGA_decimali_significativi(v2, 10, ".")
+                    Me._potGrid.Rows(7).Cells(Me.ErrIndex).Value = NUM_to_STRINGA_decimali_significativi(v2, 10, ".")
                     GoTo hail
                 End If
 
@@ -268,15 +268,15 @@ Partial Public Class frmProperties
                 Me._appearanceGrid.Rows(5).Cells(Me.ErrIndex).Style.BackColor = GetNETColorFromInt(FormController.ActiveControl.CustomValueBackcolor)
             End If
 
-            If Not Me.dgwLimits Is Nothing Then
+            If Not Me._potGrid Is Nothing Then
                 Dim cifre As Integer = AppContext.Devices(0).ECTCommObj.NumeroByteFiltratoPerVarPotenziometro(FormController.ActiveControl, AppContext.Devices(0).ECTCommObj.DevIDVAR(FormController.ActiveControl.DbMisBasePuro_get).ElfOriented)
                 FormController.ActiveControl.CustomDatoDefaultInBinario_positivo = FormController.ActiveControl.DtbDatoDefaultInBinario_positivo
                 ' This conversion uses the CustomScaling and CustomConversionANDType assigned
                 ' above. Moving it before those lines would convert with the old custom settings.
-                Me.dgwLimits.Rows(7).Cells(Me.ErrIndex).Value = NUM_to_STRINGA_decimali_significativi(FormController.ActiveControl.CustomScaling.Bintoing_X(FormController.ActiveControl.CustomDatoDefaultInBinario_positivo, cifre, IsSigned(FormController.ActiveControl.CustomConversionANDType)), 10, ".")
+                Me._potGrid.Rows(7).Cells(Me.ErrIndex).Value = NUM_to_STRINGA_decimali_significativi(FormController.ActiveControl.CustomScaling.Bintoing_X(FormController.ActiveControl.CustomDatoDefaultInBinario_positivo, cifre, IsSigned(FormController.ActiveControl.CustomConversionANDType)), 10, ".")
                 FormController.ActiveControl.CustomPotSpedDefaultSeDisab = FormController.ActiveControl.DtbPotSpedDefaultSeDisab
                 ' The cell receives a Boolean, True only when the stored value equals 1.
-                Me.dgwLimits.Rows(9).Cells(Me.ErrIndex).Value = FormController.ActiveControl.CustomPotSpedDefaultSeDisab = 1
+                Me._potGrid.Rows(9).Cells(Me.ErrIndex).Value = FormController.ActiveControl.CustomPotSpedDefaultSeDisab = 1
             End If
 
 

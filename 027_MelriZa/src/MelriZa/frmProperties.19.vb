@@ -9,7 +9,7 @@ Partial Public Class frmProperties
 #Region "Variabili a livello di modulo"
 
     ''' <summary>
-    ''' Column index used by every check below to read and write the value cells of dgCommand.
+    ''' Column index used by every check below to read and write the value cells of _commandGrid.
     ''' </summary>
     Private myCol As Byte
 
@@ -24,7 +24,7 @@ Partial Public Class frmProperties
     ''' </summary>
     Public Sub Verifica_CommandImage_type()
         ' se la riga non è abilitata, esco
-        If Not EnabledRow(dgCommand, 3) Then
+        If Not EnabledRow(_commandGrid, 3) Then
             ' esco dalla routine
             Exit Sub
         End If
@@ -32,12 +32,12 @@ Partial Public Class frmProperties
         ' GroupFlags uses the same index as the grid row being checked. When the flag is set, the
         ' cell is neither read nor stored.
         If Not FormController.GroupFlags(3) Then
-            Dim myItem As String = dgCommand.Rows(3).Cells(myCol).Value
+            Dim myItem As String = _commandGrid.Rows(3).Cells(myCol).Value
             ' The cell text is matched against the combo items by position. Text matching neither
             ' item leaves myImage_type at its default of 0, so it is stored as type 0.
-            If myItem = CType(dgCommand.Rows(3).Cells(myCol), DataGridViewComboBoxCell).Items(0).ToString Then
+            If myItem = CType(_commandGrid.Rows(3).Cells(myCol), DataGridViewComboBoxCell).Items(0).ToString Then
                 myImage_type = 0
-            ElseIf myItem = CType(dgCommand.Rows(3).Cells(myCol), DataGridViewComboBoxCell).Items(1).ToString Then
+            ElseIf myItem = CType(_commandGrid.Rows(3).Cells(myCol), DataGridViewComboBoxCell).Items(1).ToString Then
                 myImage_type = 1
             Else
             End If
@@ -58,31 +58,31 @@ Partial Public Class frmProperties
         Dim mySize As Integer
 
         ' se la riga non è abilitata, esco
-        If Not EnabledRow(dgCommand, 5) Then
+        If Not EnabledRow(_commandGrid, 5) Then
             ' esco dalla routine
             Exit Sub
         End If
-        If dgCommand IsNot Nothing Then
-            If dgCommand.Rows(5) IsNot Nothing Then
+        If _commandGrid IsNot Nothing Then
+            If _commandGrid.Rows(5) IsNot Nothing Then
                 If Not FormController.GroupFlags(5) Then
                     Try
                         ' The cell value is converted implicitly. Text that cannot convert throws,
                         ' and the size falls back to 50, which is written back to the cell.
-                        mySize = dgCommand.Rows(5).Cells(myCol).Value
+                        mySize = _commandGrid.Rows(5).Cells(myCol).Value
                     Catch ex As Exception
                         SuperDebugPrint(ex.Message)
                         mySize = 50
-                        dgCommand.Rows(5).Cells(myCol).Value = mySize.ToString
+                        _commandGrid.Rows(5).Cells(myCol).Value = mySize.ToString
                     End Try
                     ' Clamp to 15..300 and write the clamped value back so the grid shows what was
                     ' stored. For example, 400 becomes 300 and 8 becomes 15.
                     If mySize < 15 Then
                         mySize = 15
-                        dgCommand.Rows(5).Cells(myCol).Value = mySize.ToString
+                        _commandGrid.Rows(5).Cells(myCol).Value = mySize.ToString
                     End If
                     If mySize > 300 Then
                         mySize = 300
-                        dgCommand.Rows(5).Cells(myCol).Value = mySize.ToString
+                        _commandGrid.Rows(5).Cells(myCol).Value = mySize.ToString
                     End If
                     If FormController.ActiveControl.CommandSize <> mySize Then
                         FormController.ActiveControl.CommandSize = mySize
@@ -103,30 +103,30 @@ Partial Public Class frmProperties
         Dim avColor As Color
 
         ' se la riga non è abilitata, esco
-        If Not EnabledRow(dgCommand, 6) Then
+        If Not EnabledRow(_commandGrid, 6) Then
             ' esco dalla routine
             Exit Sub
         End If
-        If dgCommand IsNot Nothing Then
-            If dgCommand.Rows(6) IsNot Nothing Then
+        If _commandGrid IsNot Nothing Then
+            If _commandGrid.Rows(6) IsNot Nothing Then
                 If Not FormController.GroupFlags(6) Then
                     Try
                         ' Text that cannot convert falls back to hue 0, as with the size.
-                        myHue = dgCommand.Rows(6).Cells(myCol).Value
+                        myHue = _commandGrid.Rows(6).Cells(myCol).Value
                     Catch ex As Exception
                         SuperDebugPrint(ex.Message)
                         myHue = 0
-                        dgCommand.Rows(6).Cells(myCol).Value = myHue.ToString
+                        _commandGrid.Rows(6).Cells(myCol).Value = myHue.ToString
                     End Try
                     ' Clamp to 0..360 and write it back. For example, -20 becomes 0 and 400
                     ' becomes 360.
                     If myHue < 0 Then
                         myHue = 0
-                        dgCommand.Rows(6).Cells(myCol).Value = myHue.ToString
+                        _commandGrid.Rows(6).Cells(myCol).Value = myHue.ToString
                     End If
                     If myHue > 360 Then
                         myHue = 360
-                        dgCommand.Rows(6).Cells(myCol).Value = myHue.ToString
+                        _commandGrid.Rows(6).Cells(myCol).Value = myHue.ToString
                     End If
                     If FormController.ActiveControl.CommandHue <> myHue Then
                         FormController.ActiveControl.CommandHue = myHue
@@ -138,7 +138,7 @@ Partial Public Class frmProperties
                     ' average colour of a region of the hue-shifted image.
                     result = ChangeHue(FormController.ActiveControl.CommandHue, My.Resources.pressedQFlat)
                     avColor = GetAverageColor(result, result.Width * 0.25, result.Width * 0.5, result.Height * 0.25, result.Height * 0.5)
-                    dgCommand.Rows(6).Cells(myCol).Style.BackColor = avColor
+                    _commandGrid.Rows(6).Cells(myCol).Style.BackColor = avColor
                 End If
             End If
         End If
@@ -149,34 +149,34 @@ Partial Public Class frmProperties
     ''' </summary>
     Public Sub Verifica_CommandShortCut()
         ' se la riga non è abilitata, esco
-        If Not EnabledRow(dgCommand, 4) Then
+        If Not EnabledRow(_commandGrid, 4) Then
             ' esco dalla routine
             Exit Sub
         End If
         Dim myHotKey As Byte
         If Not FormController.GroupFlags(4) Then
-            Dim myItem As String = dgCommand.Rows(4).Cells(myCol).Value
+            Dim myItem As String = _commandGrid.Rows(4).Cells(myCol).Value
             ' Items 0 to 9 map by position to shortcut indexes 0 to 9. Text matching none of them
             ' leaves myHotKey at 0.
-            If myItem = CType(dgCommand.Rows(4).Cells(myCol), DataGridViewComboBoxCell).Items(0).ToString Then
+            If myItem = CType(_commandGrid.Rows(4).Cells(myCol), DataGridViewComboBoxCell).Items(0).ToString Then
                 myHotKey = 0
-            ElseIf myItem = CType(dgCommand.Rows(4).Cells(myCol), DataGridViewComboBoxCell).Items(1).ToString Then
+            ElseIf myItem = CType(_commandGrid.Rows(4).Cells(myCol), DataGridViewComboBoxCell).Items(1).ToString Then
                 myHotKey = 1
-            ElseIf myItem = CType(dgCommand.Rows(4).Cells(myCol), DataGridViewComboBoxCell).Items(2).ToString Then
+            ElseIf myItem = CType(_commandGrid.Rows(4).Cells(myCol), DataGridViewComboBoxCell).Items(2).ToString Then
                 myHotKey = 2
-            ElseIf myItem = CType(dgCommand.Rows(4).Cells(myCol), DataGridViewComboBoxCell).Items(3).ToString Then
+            ElseIf myItem = CType(_commandGrid.Rows(4).Cells(myCol), DataGridViewComboBoxCell).Items(3).ToString Then
                 myHotKey = 3
-            ElseIf myItem = CType(dgCommand.Rows(4).Cells(myCol), DataGridViewComboBoxCell).Items(4).ToString Then
+            ElseIf myItem = CType(_commandGrid.Rows(4).Cells(myCol), DataGridViewComboBoxCell).Items(4).ToString Then
                 myHotKey = 4
-            ElseIf myItem = CType(dgCommand.Rows(4).Cells(myCol), DataGridViewComboBoxCell).Items(5).ToString Then
+            ElseIf myItem = CType(_commandGrid.Rows(4).Cells(myCol), DataGridViewComboBoxCell).Items(5).ToString Then
                 myHotKey = 5
-            ElseIf myItem = CType(dgCommand.Rows(4).Cells(myCol), DataGridViewComboBoxCell).Items(6).ToString Then
+            ElseIf myItem = CType(_commandGrid.Rows(4).Cells(myCol), DataGridViewComboBoxCell).Items(6).ToString Then
                 myHotKey = 6
-            ElseIf myItem = CType(dgCommand.Rows(4).Cells(myCol), DataGridViewComboBoxCell).Items(7).ToString Then
+            ElseIf myItem = CType(_commandGrid.Rows(4).Cells(myCol), DataGridViewComboBoxCell).Items(7).ToString Then
                 myHotKey = 7
-            ElseIf myItem = CType(dgCommand.Rows(4).Cells(myCol), DataGridViewComboBoxCell).Items(8).ToString Then
+            ElseIf myItem = CType(_commandGrid.Rows(4).Cells(myCol), DataGridViewComboBoxCell).Items(8).ToString Then
                 myHotKey = 8
-            ElseIf myItem = CType(dgCommand.Rows(4).Cells(myCol), DataGridViewComboBoxCell).Items(9).ToString Then
+            ElseIf myItem = CType(_commandGrid.Rows(4).Cells(myCol), DataGridViewComboBoxCell).Items(9).ToString Then
                 myHotKey = 9
             Else
             End If
@@ -192,7 +192,7 @@ Partial Public Class frmProperties
     ''' sequenza di bit o meno.
     ''' </summary>
     Private Sub UpdateRowVisibility()
-        If dgCommand Is Nothing Then
+        If _commandGrid Is Nothing Then
             Exit Sub
         End If
         Dim mostra_Range As Boolean
@@ -204,8 +204,8 @@ Partial Public Class frmProperties
         ' Rows 1 and 2 appear only when there is no bit sequence. A failure is only logged and the
         ' remaining steps still run.
         Try
-            dgCommand.Rows(1).Visible = mostra_Range
-            dgCommand.Rows(2).Visible = mostra_Range
+            _commandGrid.Rows(1).Visible = mostra_Range
+            _commandGrid.Rows(2).Visible = mostra_Range
         Catch ex As Exception
             SuperDebugPrint(ex.Message)
         End Try
@@ -214,7 +214,7 @@ Partial Public Class frmProperties
         ' sequence or the command is disabled.
         mostra_PresetCommandRange = (FormController.ActiveControl.tipo <> 11) And (FormController.ActiveControl.BitSequence = "" Or Not FormController.ActiveControl.CommandEnabled)
         Dim mostra_PresetCommand As Boolean = FormController.ActiveControl.BitSequence = "" Or Not FormController.ActiveControl.CommandEnabled
-        ' Without a scaling grid, only the dgCommand rows are updated.
+        ' Without a scaling grid, only the _commandGrid rows are updated.
         If _scalingGrid Is Nothing Then
             Exit Sub
         End If

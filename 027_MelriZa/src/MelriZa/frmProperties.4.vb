@@ -53,6 +53,7 @@ Partial Public Class frmProperties
 
     Private Sub OnGridCellEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
         If _isLoaded Then Exit Sub
+        If qIvtJsrW8v5l3pMirm7C.FormController.IsLocked Then Exit Sub
         If Not InUse(CType(sender, DBDataGridView), e.RowIndex) Then Exit Sub
         AzioneSuCellaGriglia_Valore(CType(sender, DBDataGridView), e.RowIndex, e.ColumnIndex)
     End Sub
@@ -60,8 +61,10 @@ Partial Public Class frmProperties
     Private Sub OnGridCellLeave(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
         If _isLoaded Then Exit Sub
         ' While WaitPlease is set, leaving a cell does not validate, but ending an edit
-        ' (OnGridCellEndEdit) still does.
+        ' (OnGridCellEndEdit) still does; nor while the pages are being filled (IsLocked), when a
+        ' combo cell's first read under Mono can move the current cell.
         If WaitPlease Then Exit Sub
+        If qIvtJsrW8v5l3pMirm7C.FormController.IsLocked Then Exit Sub
         If Not InUse(CType(sender, DBDataGridView), e.RowIndex) Then Exit Sub
 
         ' Validation and applying values to the item run only when the active window's controller
