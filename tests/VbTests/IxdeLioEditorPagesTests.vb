@@ -179,4 +179,23 @@ Public Class IxdeLioEditorPagesTests
         Assert.All(rows, Sub(r) Assert.NotEqual("", CStr(r.Cells(0).Value)))
         Save(window, "NAMES")
     End Sub
+
+    <Fact>
+    Public Sub AChannelsDataTypeAndConversionChosenOnItsBarArePackedInItsSavedType()
+        Assert.Equal(0, data.Run("/CREATE LISTS 4"))
+        Dim window As Form = editor.OpenWindow("LISTS")
+        CType(Member(window, "MainTabs"), TabControl).SelectedTab = CType(Member(window, "TabPageChannels"), TabPage)
+        Application.DoEvents()
+        Dim channels As Object = window.GetType().Assembly.GetType("IxdeLio.EditorPages").GetMethod("GetChannelsControl", BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)
+        MainMenuStart.AnswerNextDialog("1")
+        CType(Member(channels, "ChannelsNavigator_AddNewItem"), ToolStripItem).PerformClick()
+        ' The bar's drop-downs (data type, conversion, correction, logger period) offer their items by name.
+        Dim lists As List(Of DataGridViewComboBoxCell) = CType(Member(Member(channels, "ChannelsBar"), "propertyGrid"), DataGridView).Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells(1)).OfType(Of DataGridViewComboBoxCell).ToList()
+        Assert.Equal(4, lists.Count)
+        Assert.All(lists, Sub(list) Assert.True(list.Items.Count > 1 AndAlso list.Items.Cast(Of Object).All(Function(item) CStr(item) <> "")))
+        ' The first data type and the third conversion chosen: the new channel's Type 1 becomes 0 + 2 * 256.
+        lists(0).Value = lists(0).Items(0)
+        lists(1).Value = lists(1).Items(2)
+        Assert.Equal("512", Save(window, "LISTS").Tables("Channels").Rows(0)("Type"))
+    End Sub
 End Class

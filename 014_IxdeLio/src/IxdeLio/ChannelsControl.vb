@@ -72,6 +72,21 @@ Partial Public Class ChannelsControl
             sItem = GetMenuItem(SharedVars.ApplicationMenu, "frmDeviceEditor", SharedVars.Extern_LinguaSel, "LISTDTYPE" & CStr(nItem).Trim, "", Nothing, Trovato)
         Loop
 
+        ListaConversioniBase0.Clear()
+
+        nItem = 0
+
+        sItem = GetMenuItem(SharedVars.ApplicationMenu, "frmDeviceEditor", SharedVars.Extern_LinguaSel, "LISTCONV" & CStr(nItem).Trim, "", Nothing, Trovato)
+
+        Do While Trovato
+
+            ListaConversioniBase0.Add(sItem)
+
+            nItem += 1
+
+            sItem = GetMenuItem(SharedVars.ApplicationMenu, "frmDeviceEditor", SharedVars.Extern_LinguaSel, "LISTCONV" & CStr(nItem).Trim, "", Nothing, Trovato)
+        Loop
+
         ResetRicercato()
 
         NByte_Channel_Preload.Clear()
