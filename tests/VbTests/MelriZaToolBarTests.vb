@@ -110,6 +110,29 @@ Public Class MelriZaToolBarTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The settings and descriptor-type windows take their texts from the shipped lang/MelriZa.SDBX, here in English.
+    ''' </summary>
+    <Fact>
+    Public Sub SettingsAndDescriptorTypeWindowsShowTheirTexts()
+        Dim previous As DataSet = AppContext.AppContext.LanguageData
+        AppContext.AppContext.LanguageData = New DataSet
+        AppContext.AppContext.LanguageData.ReadXml(Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "lang", "MelriZa.SDBX"))
+        MelriZaCommonModule.OperatorName = "L1"
+        Try
+            Using options As New MelriZa.frmSetCom()
+                options.Show()
+                Assert.Equal({"Settings", "Enable learn", "External knobs", "Cancel"}, {options.Text, options.learnEnable.Text, options.Serial.Text, options.ButtonCancel.Text})
+            End Using
+            Using choice As New MelriZa.frmDescriptorType(" (CAL, M1)", 1) With {.MyDb = New DataSet}
+                choice.Show()
+                Assert.Equal({"Descriptor type (CAL, M1)", "Cancel"}, {choice.Text, choice.Cancel_Button.Text})
+            End Using
+        Finally
+            AppContext.AppContext.LanguageData = previous
+        End Try
+    End Sub
+
     <Fact>
     Public Sub OptionsSavedAreReadAtTheNextStart()
         ' The profile the options are kept in, as the data folder ships it.

@@ -236,6 +236,7 @@ Public Class ZenteVexTests
         App.MenuNavigation.MenuNavigator.HandleMenuCommand(key)
         Application.DoEvents()
         Dim page As T = CType(AppForms.AppContext.MainFormContainer.frmMDI.MainPanel.Controls(0), T)
+        If folder Is Nothing Then Return page
         Dim address As ComboBox = CType(page.GetType().GetField("_indirizzo", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(page), ComboBox)
         address.Text = folder
         GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(address, {New KeyEventArgs(Keys.Enter)})
@@ -360,6 +361,25 @@ Public Class ZenteVexTests
         Finally
             PriteVia.StartupModule.SetupMapEnabled = 0
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' The settings page (Impostazioni) names its options (lang/ZenteVex.SDBX, section frmSetCom), and its learn option,
+    ''' ticked, brings the Autoapprendimento menu, which goes again once it is cleared.
+    ''' </summary>
+    <Fact>
+    Public Sub SettingsPageNamesItsOptionsAndLearnBringsItsMenu()
+        CreateDevice()
+        Dim settings As ZenteVex.frmSetCom = OpenPage(Of ZenteVex.frmSetCom)("settingsmenu", Nothing)
+        Assert.Equal("Abilita autoapprendimento", settings._LEARNENABLE_0.Text)
+        Dim learnMenu As ToolStripItem = AppForms.AppContext.MainFormContainer.frmMDI.learnmenu2
+        settings._LEARNENABLE_0.Checked = True
+        Try
+            Assert.True(learnMenu.Available)
+        Finally
+            settings._LEARNENABLE_0.Checked = False
+        End Try
+        Assert.False(learnMenu.Available)
     End Sub
 
     ''' <summary>
