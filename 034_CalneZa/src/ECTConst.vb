@@ -66,6 +66,7 @@ Public Module ECTConst
         INFO_ADDRESS_STATIC = 2
         TABADR = 2
         PRG_fixedAddress = 2
+        AddressMicroWareUser = 2
         TYPE_FACTORY = 3
         FACTORYAddress = 3
         ADDRESS_ELF = 3
@@ -88,7 +89,6 @@ Public Module ECTConst
         FunctionTable = 8
         IEC61499Function = 9
         SourceDeviceAndFunction = 10
-        AddressMicroWareUser = 11
         SlowEnum = 12
         datasheet_address_type = 14
         eCT_CalibrationItem = 15

@@ -213,6 +213,12 @@ Public Class ZenteVexTests
         setup.ItemArray = device.Tables("MemoryMap").Rows(0).ItemArray
         setup("ID") = "ECF" : setup("CalibrationType") = 3
         device.Tables("MemoryMap").Rows.Add(setup)
+        ' An output test for the diagnosis page: injectors (ID 1), output 3, command 12; its variables at static table entries 40 to 44.
+        Dim test As DataTable = device.Tables.Add("TabDiagOUT")
+        For Each column As String In {"ID", "Output", "Command", "CommandOffset", "CommandST", "DiagONTimeBits", "DiagONTimeBitsST", "DiagOFFTimeBits", "DiagOFFTimeBitsST", "DiagTimes", "DiagTimesST", "DiagStatusST", "DiagONTimeRes", "DiagOFFTimeRes", "DiagONTimeMult", "DiagOFFTimeMult"}
+            test.Columns.Add(column)
+        Next
+        test.Rows.Add(1, 3, 12, 0, 40, 10, 41, 5, 42, 3, 43, 44, "ms", "ms", 1, 1)
         device.WriteXml(Path.Combine(start.DataDir, "DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
         File.Delete(Path.Combine(start.DataDir, "DEVICE", "Device.DLIX"))
         File.Delete(Path.Combine(start.DataDir, "DEVICE", "Devices.xml"))
@@ -380,6 +386,32 @@ Public Class ZenteVexTests
             settings._LEARNENABLE_0.Checked = False
         End Try
         Assert.False(learnMenu.Available)
+    End Sub
+
+    ''' <summary>
+    ''' The output diagnosis page (Diagnosi > Attivazione uscite) runs the chosen output's test on the ECU: its repeats,
+    ''' off and on times and its command go to the variables its static table entries give, and the status read back
+    ''' (0) is reported as passed.
+    ''' </summary>
+    <Fact>
+    Public Sub OutputDiagnosisSendsTheTestAndReportsItsStatus()
+        CreateDevice()
+        EcuMemory(0, 4, {0, 0, &H40, 0})
+        For entry As Integer = 40 To 44
+            EcuMemory(&H4000 + entry * 6, 6, {0, 0, &H20, CByte(entry * 2), 2, 0})
+            EcuMemory(&H2000 + entry * 2, 2, {0, 0})
+        Next
+        ' Switched on in the settings page, as the Diagnosi menu's entry needs.
+        OpenPage(Of ZenteVex.frmSetCom)("settingsmenu", Nothing)._DiagnosiOutput_0.Checked = True
+        Try
+            Dim page As ZenteVex.frmDiagSelection = OpenPage(Of ZenteVex.frmDiagSelection)("outputdiagnosemenu", Nothing)
+            page.DActionsGrid.CurrentCell = page.DActionsGrid.Rows(1).Cells(0)
+            Assert.Empty(Answered(Sub() page.GoCommand.PerformClick(), "", ""))
+            Assert.Equal({12, 10, 5, 3}, {40, 41, 42, 43}.Select(Function(entry) CInt(EcuMemory(&H2000 + entry * 2, 2).Max())))
+            Assert.Equal({"Esito positivo", "Fine del test"}, page.ReportGrid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.HeaderCell.Value)))
+        Finally
+            OpenPage(Of ZenteVex.frmSetCom)("settingsmenu", Nothing)._DiagnosiOutput_0.Checked = False
+        End Try
     End Sub
 
     ''' <summary>

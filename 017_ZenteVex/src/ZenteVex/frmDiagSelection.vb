@@ -629,10 +629,12 @@ Public Class frmDiagSelection
 
                 Dim Objx As New TalvaLor.CtrlWinClass
 
-                DeviceSelection.DevicePropertyLoader.LoadDeviceProperties(dmem, DeviceNameWasStillInXMLLogicName, ReportDevice, CommunicationErrorMessage)
+                ' The device's key in the communication object (DevIDVAR), which the ECU calls below take; ReportDevice is its file.
+                Dim DeviceKey As String = ""
+                DeviceSelection.DevicePropertyLoader.LoadDeviceProperties(dmem, DeviceNameWasStillInXMLLogicName, ReportDevice, DeviceKey)
 
-                Dim VersioneCp As String = StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(ReportDevice).CpVersion
-                Objx.DbMisBasePuro_set(ReportDevice)
+                Dim VersioneCp As String = StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(DeviceKey).CpVersion
+                Objx.DbMisBasePuro_set(DeviceKey)
 
                 Objx.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.AddressMicroWareUser
                 Objx.VarAddressAndSize.VarSource.StaticTableIndex = TabDiagOutRows(0)("DiagTimesST")
@@ -640,13 +642,13 @@ Public Class frmDiagSelection
                 StartupModule.ServerNodes(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(JalriRia.MainFormController._isDeviceMode, Objx)
 
                 If Not Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).IsOK Then
-                    StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(ReportDevice, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_DiagTimes_Address", StartupModule.LanguageCode, Nothing), False)
+                    StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(DeviceKey, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_DiagTimes_Address", StartupModule.LanguageCode, Nothing), False)
                 Else
                     ' First of four chained writes: repeat count, off time, on time, then the
                     ' command. Each write sits in the Else of the previous address check. A failed
                     ' address lookup skips every later write, so the command is only sent after
                     ' all three timing values have gone out.
-                    StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(ReportDevice, Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).ReadOnlyAddressValue, DiagINTERVALTimes, Objx.VarAddressAndSize.VarSource.VariableDesignedSize(JalriRia.MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(ReportDevice).LSBMSB)
+                    StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(DeviceKey, Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).ReadOnlyAddressValue, DiagINTERVALTimes, Objx.VarAddressAndSize.VarSource.VariableDesignedSize(JalriRia.MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(DeviceKey).LSBMSB)
                     ContaSCANAggPar += 1
                     TimeModule.msPause(100)
 
@@ -657,9 +659,9 @@ Public Class frmDiagSelection
                     StartupModule.ServerNodes(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(JalriRia.MainFormController._isDeviceMode, Objx)
 
                     If Not Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).IsOK Then
-                        StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(ReportDevice, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_DiagOFFTimeBits_Address", StartupModule.LanguageCode, Nothing), False)
+                        StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(DeviceKey, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_DiagOFFTimeBits_Address", StartupModule.LanguageCode, Nothing), False)
                     Else
-                        StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(ReportDevice, Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).ReadOnlyAddressValue, DiagOFFTimeBits, Objx.VarAddressAndSize.VarSource.VariableDesignedSize(JalriRia.MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(ReportDevice).LSBMSB)
+                        StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(DeviceKey, Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).ReadOnlyAddressValue, DiagOFFTimeBits, Objx.VarAddressAndSize.VarSource.VariableDesignedSize(JalriRia.MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(DeviceKey).LSBMSB)
                         ContaSCANAggPar += 1
                         TimeModule.msPause(100)
 
@@ -670,9 +672,9 @@ Public Class frmDiagSelection
                         StartupModule.ServerNodes(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(JalriRia.MainFormController._isDeviceMode, Objx)
 
                         If Not Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).IsOK Then
-                            StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(ReportDevice, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_DiagONTimeBits_Address", StartupModule.LanguageCode, Nothing), False)
+                            StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(DeviceKey, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_DiagONTimeBits_Address", StartupModule.LanguageCode, Nothing), False)
                         Else
-                            StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(ReportDevice, Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).ReadOnlyAddressValue, DiagONTimeBits, Objx.VarAddressAndSize.VarSource.VariableDesignedSize(JalriRia.MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(ReportDevice).LSBMSB)
+                            StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(DeviceKey, Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).ReadOnlyAddressValue, DiagONTimeBits, Objx.VarAddressAndSize.VarSource.VariableDesignedSize(JalriRia.MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(DeviceKey).LSBMSB)
                             ContaSCANAggPar += 1
                             TimeModule.msPause(100)
 
@@ -684,9 +686,9 @@ Public Class frmDiagSelection
                             StartupModule.ServerNodes(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(JalriRia.MainFormController._isDeviceMode, Objx)
 
                             If Not Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).IsOK Then
-                                StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(ReportDevice, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_CommandVariable_Address", StartupModule.LanguageCode, Nothing), False)
+                                StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(DeviceKey, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_CommandVariable_Address", StartupModule.LanguageCode, Nothing), False)
                             Else
-                                StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(ReportDevice, Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).ReadOnlyAddressValue, Command, Objx.VarAddressAndSize.VarSource.VariableDesignedSize(JalriRia.MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(ReportDevice).LSBMSB)
+                                StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(DeviceKey, Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).ReadOnlyAddressValue, Command, Objx.VarAddressAndSize.VarSource.VariableDesignedSize(JalriRia.MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(DeviceKey).LSBMSB)
                                 ContaSCANAggPar += 1
 
                             End If
@@ -709,12 +711,12 @@ Public Class frmDiagSelection
 
 
                             If DiagResultST > -1 Then
-                                If StartupModule.ServerNodes(0).ECTCommObj.SCO_get_valore_da_posizione_tab_statica(JalriRia.MainFormController._isDeviceMode, ReportDevice, Trim(Str(DiagResultST)), ValueOfResult) Then
+                                If StartupModule.ServerNodes(0).ECTCommObj.SCO_get_valore_da_posizione_tab_statica(JalriRia.MainFormController._isDeviceMode, DeviceKey, Trim(Str(DiagResultST)), ValueOfResult) Then
                                     ResultCurrentUnsignedInteger = ValueOfResult
                                 End If
                             End If
 
-                            If StartupModule.ServerNodes(0).ECTCommObj.SCO_get_valore_da_posizione_tab_statica(JalriRia.MainFormController._isDeviceMode, ReportDevice, Trim(Str(DiagStatusST)), ValueOfStatus) Then
+                            If StartupModule.ServerNodes(0).ECTCommObj.SCO_get_valore_da_posizione_tab_statica(JalriRia.MainFormController._isDeviceMode, DeviceKey, Trim(Str(DiagStatusST)), ValueOfStatus) Then
 
                                 ' StatusCurrentInteger is still 0 here, so only a nonzero status
                                 ' gets in, and LedColour ends as 2 (red).
@@ -1260,10 +1262,12 @@ Public Class frmDiagSelection
                     ' Uses CommandST of the first row, without CommandOffset.
                     ComandoOffset_in_Variabili_End_Of_Process = TabDiagOUT.Rows(0)("CommandST")
 
-                    DeviceSelection.DevicePropertyLoader.LoadDeviceProperties(dmem, DeviceNameWasStillInXMLLogicName, ReportDevice, CommunicationErrorMessage)
+                    ' The device's key in the communication object (DevIDVAR), which the ECU calls below take; ReportDevice is its file.
+                    Dim DeviceKey As String = ""
+                    DeviceSelection.DevicePropertyLoader.LoadDeviceProperties(dmem, DeviceNameWasStillInXMLLogicName, ReportDevice, DeviceKey)
 
-                    Dim VersioneCp As String = StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(ReportDevice).CpVersion
-                    Objx.DbMisBasePuro_set(ReportDevice)
+                    Dim VersioneCp As String = StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(DeviceKey).CpVersion
+                    Objx.DbMisBasePuro_set(DeviceKey)
                     Objx.VarAddressAndSize.VarSource.Type = ECTConst.AddressType.AddressMicroWareUser
                     Objx.VarAddressAndSize.VarSource.StaticTableIndex = ComandoOffset_in_Variabili_End_Of_Process
 
@@ -1274,9 +1278,9 @@ Public Class frmDiagSelection
                         StartupModule.ServerNodes(0).ECTCommObj.SCO_Get_Indirizzo_Reale_Da_Controllo_Di_Comunicazione_2(JalriRia.MainFormController._isDeviceMode, Objx)
                     Loop Until Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).IsOK Or Stopper.ElapsedMilliseconds > 2000
                     If Not Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).IsOK Then
-                        StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(ReportDevice, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_DiagCommand_Address", StartupModule.LanguageCode, Nothing), False)
+                        StartupModule.ServerNodes(0).ECTCommObj.MessaggioProblemaComunicazione(DeviceKey, MessageTexts.DialogTexts.CommonMenuFile, StartupModule.DefaultLanguageId, EvneZa.VoceDiDatabaseMenu(MessageTexts.DialogTexts.CommonMenuFile, "CommunicationErrorMessages", "DETAILED_ERROR_DiagCommand_Address", StartupModule.LanguageCode, Nothing), False)
                     Else
-                        StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(ReportDevice, Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).ReadOnlyAddressValue, &HFF, Objx.VarAddressAndSize.VarSource.VariableDesignedSize(JalriRia.MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(ReportDevice).LSBMSB)
+                        StartupModule.ServerNodes(0).ECTCommObj.WriteCAN_numero_versioni(DeviceKey, Objx.VarAddressAndSize.VarSource.FullAddressProperty(JalriRia.MainFormController._isDeviceMode).ReadOnlyAddressValue, &HFF, Objx.VarAddressAndSize.VarSource.VariableDesignedSize(JalriRia.MainFormController._isDeviceMode), StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR(DeviceKey).LSBMSB)
                         ' This write is counted too, so ContaSCANAggPar never returns to 0 after a
                         ' reset.
                         ContaSCANAggPar += 1
