@@ -205,6 +205,13 @@ Public Class ZenteVexTests
         Dim device As New DataSet()
         device.ReadXml(Path.Combine(start.DataDir, "DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlReadMode.ReadSchema)
         device.Tables("CalibrationTypes").Rows.Add("MAIN", 1, "0x1000")
+        ' A learn row for the learn functions page: its fuel, boost and knock resets and throttle position at static table
+        ' entries 50 to 53 (the areas below copy it: three learn rows, three tables).
+        Dim learn As DataRow = device.Tables("MemoryMap").Rows(0)
+        learn("LearnEnable") = True : learn("XA_ResetFuelLearnAddress") = "*50" : learn("XA_ResetBoostLearnAddress") = "*51"
+        learn("XA_ResetKnockLearnAddress") = "*52" : learn("XA_ThrottlePositionLearnAddress") = "*53"
+        ' The general reset's answer, which the page reads for every reset (the device editor makes no such column).
+        device.Tables("TabCan").Columns.Add("AnswerToLearnReset")
         Dim flash As DataRow = device.Tables("MemoryMap").NewRow()
         flash.ItemArray = device.Tables("MemoryMap").Rows(0).ItemArray
         flash("ID") = "BIN" : flash("ToDeviceVia") = 2 : flash("CalibrationType") = 0 : flash("Counter") = 2 : flash("FlashCodeStart") = &H8000 : flash("FlashCodeSize") = 4096
@@ -263,8 +270,8 @@ Public Class ZenteVexTests
 
     ' Runs a page's command, answering the windows it opens as the user does: the map's name (input boxes) with name,
     ' the save window with the file saved, any question (the profile's, such as a header's update) with No; the messages
-    ' closed, each as its title and text.
-    Private Shared Function Answered(ByVal command As Action, ByVal name As String, ByVal saved As String) As List(Of String)
+    ' closed, each as its title and text (shown run while each is on screen).
+    Private Shared Function Answered(ByVal command As Action, ByVal name As String, ByVal saved As String, Optional ByVal shown As Action = Nothing) As List(Of String)
         Dim messages As New List(Of String)
         Dim answer As New Timer With {.Interval = 200}
         AddHandler answer.Tick, Sub()
@@ -285,6 +292,7 @@ Public Class ZenteVexTests
                                         ElseIf f.Modal Then
                                             Dim text As Reflection.FieldInfo = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                                             If text IsNot Nothing Then messages.Add(f.Text & ": " & CStr(text.GetValue(f)).Trim())
+                                            If shown IsNot Nothing Then shown()
                                             f.Close()
                                         End If
                                     Next
@@ -411,6 +419,38 @@ Public Class ZenteVexTests
             Assert.Equal({"Esito positivo", "Fine del test"}, page.ReportGrid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.HeaderCell.Value)))
         Finally
             OpenPage(Of ZenteVex.frmSetCom)("settingsmenu", Nothing)._DiagnosiOutput_0.Checked = False
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The learn functions page (Autoapprendimento > Funzioni di apprendimento) lists the resets and the position that
+    ''' the device's learn rows give addresses for and enables its buttons; behind the key, the fuel reset of the first
+    ''' table writes its request (3) to its variable in the ECU stand-in, and the throttle minimum writes 1; the stand-in
+    ''' gives back the request, not the ECU's answer, so each ends in its message that the ECU did not confirm it.
+    ''' </summary>
+    <Fact>
+    Public Sub LearnPageListsItsResetsAndPositionAndSendsThem()
+        CreateDevice()
+        EcuMemory(0, 4, {0, 0, &H40, 0})
+        For entry As Integer = 50 To 53
+            EcuMemory(&H4000 + entry * 6, 6, {0, 0, &H20, CByte(entry * 2), 2, 0})
+        Next
+        OpenPage(Of ZenteVex.frmSetCom)("settingsmenu", Nothing)._LEARNENABLE_0.Checked = True
+        Try
+            Dim page As ZenteVex.frmLearn = OpenPage(Of ZenteVex.frmLearn)("learnfunctionsmenu", Nothing)
+            Assert.Equal({"Apprendimento carburante", "Apprendimento sovralimentazione", "Apprendimento detonazione"}, page.TipoDiReset.Items.Cast(Of String)())
+            Assert.Equal({"Posizione farfalla"}, page.TipoDiRegolazione.Items.Cast(Of String)())
+            Assert.True(page.CMD1.Enabled AndAlso page.MinCommand.Enabled AndAlso page.MaxCommand.Enabled)
+            ' Without the key the button sends nothing (it connects and takes the device first); behind it, what it runs.
+            Assert.Empty(Answered(Sub() page.CMD1.PerformClick(), "", ""))
+            Dim written As New List(Of Integer)
+            Assert.Equal({": Azzeramento dell'apprendimento non confermato dalla centralina ( 1)."}, Answered(Sub() page.reset_Learn("XA_ResetFuelLearnAddress"), "", "", Sub() written.Add(EcuMemory(&H2000 + 100, 2).Max())))
+            Assert.Equal({": Minimo non appreso: la centralina non l'ha confermato."}, Answered(Sub() page.ok_apprendimento_minimo("XA_ThrottlePositionLearnAddress"), "", "", Sub() written.Add(EcuMemory(&H2000 + 106, 2).Max())))
+            Assert.Equal({3, 1}, written)
+        Finally
+            OpenPage(Of ZenteVex.frmSetCom)("settingsmenu", Nothing)._LEARNENABLE_0.Checked = False
+            ' The static table's start, read here, read again by the next test.
+            PriteVia.StartupModule.ServerNodes(0).ECTCommObj.DevIDVAR("ENGINE").StaticTableStartAddress.Initialize()
         End Try
     End Sub
 
