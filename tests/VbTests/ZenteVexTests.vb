@@ -430,4 +430,25 @@ Public Class ZenteVexTests
         Assert.Single(history.Split("|"c), Function(folder) folder.EndsWith("\CRP", StringComparison.OrdinalIgnoreCase))
     End Sub
 
+    ''' <summary>
+    ''' The CRP page's list holds one kind of file: a .CPT added after a .HDR is refused with the message that says why.
+    ''' </summary>
+    <Fact>
+    Public Sub CrpListRefusesAFileOfTheOtherKind()
+        CreateDevice()
+        Directory.CreateDirectory(Path.Combine(start.DataDir, "CRPMIX"))
+        File.WriteAllText(Path.Combine(start.DataDir, "CRPMIX", "A.HDR"), "first")
+        File.WriteAllText(Path.Combine(start.DataDir, "CRPMIX", "B.CPT"), "second")
+        OpenPage(Of ZenteVex.frmReceive)("receivemainmapmenu", "CRPMIX")
+        PriteVia.StartupModule.HdpCrpEnabled = 1
+        Dim page As ZenteVex.frmCRPManager = OpenPage(Of ZenteVex.frmCRPManager)("HDRCRPmenu", "CRPMIX")
+        Dim messages As New List(Of String)
+        For Each name As String In {"A.HDR", "B.CPT"}
+            page.ListaBin.CurrentCell = page.ListaBin.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(1).Value) = name).Cells(1)
+            messages.AddRange(Answered(Sub() page.AddToList.PerformClick(), "", ""))
+        Next
+        Assert.Equal(1, page.ListaCrp.Rows.Count)
+        Assert.Single(messages, Function(m) m.EndsWith("Il pacchetto contiene già file dell'altro tipo: file HDR e CPT non si possono unire."))
+    End Sub
+
 End Class
