@@ -157,6 +157,24 @@ Public Class MelriZaEditorObjectsTests
         Assert.All(back, Sub(c) Assert.Equal("ENGINE", c.DbMisBasePuro_get()))
     End Sub
 
+    ''' <summary>A page whose device was removed since it was saved: its opening asks (message 18, the shipped text) for another device; No opens nothing.</summary>
+    <Fact>
+    Public Sub PageWhoseDeviceIsGoneAsksForAnotherOne()
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        AddThroughPicker(page, "WINEDITOR_POPUP_MEASURE", Sub(picker) TickChannel(picker, "RPM"))
+        page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
+        Dim saved As String = MelriZaCommonModule.FormStates(slot).Databasepath & "\PAGE.WDBX"
+        MelriZaDisplayTests.ClosePages()
+        MelriZaCommonModule.ControlCache.Clear()
+        MelriZaCommonModule.FormStates = New MelriZa.DisplayFormStateClass() {New MelriZa.DisplayFormStateClass()}
+        Directory.Delete(Path.Combine("DEVICE", "ENGINE.DEV"), True)
+        Dim opened As Integer
+        Dim asked As List(Of String) = DalmeTraDevice.Answered(Sub() opened = CalibrationTools.OpenDeviceWindow(saved, True, MelriZa.DisplayFormStateClass.CONTAINER_TYPE.CHANNELITEMS, ""))
+        Assert.Equal(-1, opened)
+        Assert.Matches("^Device \[.*ENGINE.*\] not found\. Choose another one\?$", asked(0))
+    End Sub
+
     <Fact>
     Public Sub LedAndPotShowTheirChannelsPolledFromTheEcu()
         Dim made As List(Of TalvaLor.CtrlWinClass) = PageOnLine("WINEDITOR_POPUP_LED", "WINEDITOR_POPUP_POT")
