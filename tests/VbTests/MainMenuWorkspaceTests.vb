@@ -69,4 +69,51 @@ Public Class MainMenuWorkspaceTests
         Assert.Equal(1, CalibrationEditorModule.Sessions(0).GetPendingCount())
     End Sub
 
+    <Fact>
+    Public Sub AChangedCalibrationLeftByItsEditorOffersToRenameItsTable()
+        ' The device: its main calibration (256 bytes at &H1000) holds its name, 10 bytes at offset 16 (the Type 50 value).
+        Dim device As New DataSet
+        device.ReadXml(Path.Combine(start.DataDir, "Templates", "template.XML"), XmlReadMode.ReadSchema)
+        Dim name As DataRow = device.Tables("CalibrationValues").NewRow()
+        name("CalibrationTypeID") = "MAIN" : name("Type") = 50 : name("OffsetByte") = 16 : name("NByte") = 10
+        device.Tables("CalibrationValues").Rows.Add(name)
+        Directory.CreateDirectory(Path.Combine(start.DataDir, "DEVICE", "ENGINE.DEV"))
+        device.WriteXml(Path.Combine(start.DataDir, "DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
+        MainMenuStartup.SharedData.LoadDeviceList(Nothing, MainMenuStartup.RemoteDeviceManager, MainMenuStartup.DeviceAlterMode, "TEST", False, True, False)
+        ' The line to the ECU stand-in and the lines the start lists; the ECU's static table at &H4000 (its start at address
+        ' 0 of the stand-in's image file) and the table's name in its memory.
+        MainMenuStartup.ServerNodes = TalvaLor.EvneZa.GetIps(False)
+        MainMenuStartup.ExtraFilePaths = New List(Of String) From {"CAN", "K-LINE", "ETHERNET"}
+        Using image As New FileStream(Path.Combine(Path.GetTempPath(), "EcbClientDLL-ecu.img"), FileMode.OpenOrCreate, FileAccess.Write, FileShare.ReadWrite)
+            image.Write({0, 0, &H40, 0}, 0, 4)
+            image.Seek(&H1010, SeekOrigin.Begin)
+            image.Write(Text.Encoding.ASCII.GetBytes("MAP7 10:15"), 0, 10)
+        End Using
+
+        ' The calibration editor (client 2) opens the calibration and changes it; the session's sync with the ECU, as its leaving runs it.
+        Dim edit As New EvneZa.PassaggioDatiEditazioneCalibrazione With {.FullDeviceName = "ENGINE".ToCharArray, .Descriptor = "MAIN".ToCharArray, .CalibrationType = 1, .CalibrationIndex1based = 1,
+            .CalibrationStartAddress = &H1000, .CalibrationSize = 256, .ECTModifierClientID = 2, .ECTObjectGUID = "CHANGED".ToCharArray}
+        CalibrationEditorModule.Sessions.RemoveAll(Function(s) EvneZa.UguaglianzaDatiEditazioneCalibrazione(s.EditData, edit))
+        CalibrationEditorModule.RegisterEdit(edit)
+        CalibrationEditorModule.RecordChange(edit, Nothing)
+        ' Each message read and closed (a question so answered No).
+        Dim messages As New List(Of String)
+        Dim answer As New Timer With {.Interval = 200}
+        AddHandler answer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                        Dim text As Reflection.FieldInfo = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                        If text IsNot Nothing Then messages.Add(CStr(text.GetValue(f)).Trim()) : f.Close()
+                                    Next
+                                End Sub
+        answer.Start()
+        Try
+            CalibrationEditorModule.Sessions.Last().SyncWithDevice(Nothing)
+        Finally
+            answer.Dispose()
+        End Try
+        Assert.Equal(1, messages.Count)
+        Assert.Contains(messages(0), {"La tabella (MAP7) è stata modificata. Cambiarne il nome nell'ECU?", "The table (MAP7) has been changed. Rename it in the ECU?"})
+        CalibrationEditorModule.Sessions.RemoveAll(Function(s) EvneZa.UguaglianzaDatiEditazioneCalibrazione(s.EditData, edit))
+    End Sub
+
 End Class
