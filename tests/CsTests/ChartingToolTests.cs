@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Data;
 using System.IO;
+using System.Reflection;
 using System.Windows.Forms;
 using ElneTix;
 using Xunit;
@@ -97,6 +98,65 @@ public class ChartingToolTests
             {
                 chart.StopWorker2();
             }
+        }
+    }
+
+    [Fact]
+    public void ToConstantSamplingRateAsksItsQuestionOnALogWithUnevenTimes()
+    {
+        object oldPath = CalneZa.RegistryUtilityModule.GetJalriRiaSettingRegistryValue("Path");
+        FieldInfo texts = typeof(LanguageAndUIStaticClass).GetField("applicationMenu", BindingFlags.NonPublic | BindingFlags.Static);
+        var shown = new List<string>();
+        // Answers the window's modal dialogs: the time column and the channels and range with OK, the question with No (its text kept).
+        var timer = new Timer { Interval = 100 };
+        timer.Tick += (s, e) =>
+        {
+            foreach (Form f in Application.OpenForms)
+            {
+                FieldInfo message = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
+                if (message != null)
+                {
+                    shown.Add((string)message.GetValue(f));
+                    f.DialogResult = DialogResult.No;
+                }
+                else if (f.Modal)
+                    (f.AcceptButton ?? (IButtonControl)f.Controls.Find("okButton", true)[0]).PerformClick();
+                else continue;
+                break;
+            }
+        };
+        // A data folder with the tool's texts (lang) and the Common folder where it keeps its channel layouts.
+        string data = TempFile("");
+        Directory.CreateDirectory(Path.Combine(data, "Common"));
+        Directory.CreateDirectory(Path.Combine(data, "lang"));
+        foreach (string name in new[] { "WelneRex.SDBX", "MelsaVik.SDBX" })
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "lang", name), Path.Combine(data, "lang", name));
+        CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", data);
+        texts.SetValue(null, null);   // the texts are read again, from this data folder
+        LanguageAndUIStaticClass.IndividuaLingua(0);
+        timer.Start();
+        try
+        {
+            // A CSV log whose times are not evenly spaced.
+            string log = TempFile(".CSV");
+            File.WriteAllText(log, "Time;EngineSpeed;CoolantTemperature\n0;800;20\n0.1;900;21\n0.25;1000;22\n");
+            using (var form = new WelneRex.FrmMDI(log))
+            {
+                typeof(WelneRex.FrmMDI).Assembly.GetType("ChartingLauncher.Bootstrapper").GetField("MainForm").SetValue(null, form);
+                T Field<T>(string name) => (T)typeof(WelneRex.FrmMDI).GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form);
+                Field<ZentaRio.EFIChart>("chart").SetAllSeriesVisible(true);   // the channel panel's Show all
+                ToolStripMenuItem toConstant = Field<ToolStripMenuItem>("toConstantSamplingRateMenu");
+                Assert.True(toConstant.Enabled);
+                toConstant.PerformClick();
+                Assert.Equal(new[] { "Ricampionare i canali visualizzati a una frequenza di campionamento costante? I dati in memoria saranno sostituiti." }, shown);
+            }
+        }
+        finally
+        {
+            timer.Dispose();
+            CalneZa.RegistryUtilityModule.SetJalriRiaSettingRegistryValue("Path", oldPath ?? "");
+            texts.SetValue(null, null);
+            Directory.Delete(data, true);
         }
     }
 }
