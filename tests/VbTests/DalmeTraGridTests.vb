@@ -194,6 +194,34 @@ Public Class DalmeTraGridTests
     End Sub
 
     <Fact>
+    Public Sub BreakpointsInsertedAskTheirCountUpToTheHiddenLines()
+        DalmeTraDevice.UseCalibrationDevice()
+        OpenMap(0)
+        Dim grid As DataGridView = DalmeTraStart.Part(Of DataGridView)(window, "Grid_New")
+        grid.CurrentCell = grid.Rows(0).Cells(2)
+        Click("BUTTON04")
+        Click("BUTTON07")
+        ' BUTTON06 asks how many breakpoints (the one hidden line), 1 typed, then the value, 6 typed.
+        Dim prompts As New List(Of String)
+        Dim answer As New Timer With {.Interval = 100}
+        AddHandler answer.Tick, Sub()
+                                    For Each box As CalneZa.frmCustomInputBox In Application.OpenForms.OfType(Of CalneZa.frmCustomInputBox)().Where(Function(f) f.Visible).ToList()
+                                        prompts.Add(box.Controls.Find("lbl0", True)(0).Text)
+                                        box.Controls.Find("Testo", True)(0).Text = If(prompts.Count = 1, "1", "6")
+                                        CType(box.Controls.Find("_comandi_0", True)(0), Button).PerformClick()
+                                    Next
+                                End Sub
+        answer.Start()
+        grid.CurrentCell = grid.Rows(0).Cells(2)
+        Click("BUTTON06")
+        answer.Stop()
+        Assert.Equal("Quanti breakpoint inserire? (1 : 1)", prompts(0))
+        Assert.Equal("3,5,6;8,10,10;11,13,13", String.Join(";", grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join(",", r.Cells.Cast(Of DataGridViewCell).Skip(1).Where(Function(c) c.OwningColumn.Visible).Select(Function(c) CStr(c.Value))))))
+        Click("BUTTON09")
+        Click("BUTTON04")
+    End Sub
+
+    <Fact>
     Public Sub RelationsMapShowsTheChosenMap()
         DalmeTraDevice.UseCalibrationDevice()
         OpenMap(0)
