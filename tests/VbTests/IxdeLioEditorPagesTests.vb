@@ -198,4 +198,25 @@ Public Class IxdeLioEditorPagesTests
         lists(1).Value = lists(1).Items(2)
         Assert.Equal("512", Save(window, "LISTS").Tables("Channels").Rows(0)("Type"))
     End Sub
+
+    <Fact>
+    Public Sub AFormulaNameAlreadyUsedIsRefusedWithItsMessage()
+        Assert.Equal(0, data.Run("/CREATE TWINS 8"))
+        Dim window As Form = editor.OpenWindow("TWINS")
+        Member("IxdeLio.Generico", "SharedVars").Extern_LinguaSel = "L1"
+        CType(Member(window, "MainTabs"), TabControl).SelectedTab = CType(Member(window, "TabPageCalibrations"), TabPage)
+        CType(Member(window, "TabCalibrationsObjects"), TabControl).SelectedTab = CType(Member(window, "TabPageCalibrationFormulas"), TabPage)
+        Application.DoEvents()
+        Dim formulas As Object = window.GetType().Assembly.GetType("IxdeLio.EditorPages").GetMethod("GetFormulasControl", BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)
+        ' F1 added, then F1 again: refused with its message (message 11), the name asked again and given up (empty).
+        Dim shown As String = Nothing
+        OnDialogs(window, Answer("F1"), Answer("F1"), Sub(box As Form)
+                                                          shown = CStr(box.GetType().GetField("msgbox_text", AnyMember).GetValue(box))
+                                                          box.Close()
+                                                      End Sub, Answer(""))
+        CType(Member(formulas, "Formulas_Navigator_Aggiungi"), ToolStripItem).PerformClick()
+        CType(Member(formulas, "Formulas_Navigator_Aggiungi"), ToolStripItem).PerformClick()
+        Assert.Equal("The name is already used.", shown)
+        Assert.Equal(1, Save(window, "TWINS").Tables("CalibrationFormulas").Select("ID = 'F1'").Length)
+    End Sub
 End Class
