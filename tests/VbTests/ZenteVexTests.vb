@@ -210,8 +210,6 @@ Public Class ZenteVexTests
         Dim learn As DataRow = device.Tables("MemoryMap").Rows(0)
         learn("LearnEnable") = True : learn("XA_ResetFuelLearnAddress") = "*50" : learn("XA_ResetBoostLearnAddress") = "*51"
         learn("XA_ResetKnockLearnAddress") = "*52" : learn("XA_ThrottlePositionLearnAddress") = "*53"
-        ' The general reset's answer, which the page reads for every reset (the device editor makes no such column).
-        device.Tables("TabCan").Columns.Add("AnswerToLearnReset")
         Dim flash As DataRow = device.Tables("MemoryMap").NewRow()
         flash.ItemArray = device.Tables("MemoryMap").Rows(0).ItemArray
         flash("ID") = "BIN" : flash("ToDeviceVia") = 2 : flash("CalibrationType") = 0 : flash("Counter") = 2 : flash("FlashCodeStart") = &H8000 : flash("FlashCodeSize") = 4096

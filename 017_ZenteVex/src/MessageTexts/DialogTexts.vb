@@ -11,13 +11,12 @@ Namespace MessageTexts
         Public CommonMenuFile As New DataSet
 
         ''' <summary>
-        ''' Loads both menu files (again when they were already read).
+        ''' Starts both menu files empty: MainFormController.InitializeApplication, which the start runs
+        ''' next, reads them into these (reading them here too gave each row twice).
         ''' </summary>
         Public Sub LoadTexts()
             AppMenuFile = New DataSet
             CommonMenuFile = New DataSet
-            CalneZa.EvneZa.CaricaFileMenu("ZenteVex", AppMenuFile)
-            CalneZa.EvneZa.CaricaFileMenu("MelsaVik", CommonMenuFile)
         End Sub
 
         ''' <summary>
