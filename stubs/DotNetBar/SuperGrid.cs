@@ -352,6 +352,14 @@ namespace DevComponents.DotNetBar.SuperGrid
             protected override void OnMouseClick(MouseEventArgs e) { if (!toggled) base.OnMouseClick(e); }
             protected override void OnDoubleClick(EventArgs e) { if (!toggled) base.OnDoubleClick(e); }
             protected override void OnMouseDoubleClick(MouseEventArgs e) { if (!toggled) base.OnMouseDoubleClick(e); }
+            /// <summary>Makes cell the current one. Mono's move scrolls to the cell first and, where the view is too short to show a whole row, reads
+            /// the row before the first for a row below the top that is not the last: there the cell is made current without that scroll.</summary>
+            internal void MakeCurrent(DataGridViewCell cell)
+            {
+                var move = DisplayedRowCount(false) > 0 ? null : typeof(DataGridView).GetMethod("MoveCurrentCell", BindingFlags.NonPublic | BindingFlags.Instance);
+                if (move == null) CurrentCell = cell;
+                else move.Invoke(this, new object[] { cell.ColumnIndex, cell.RowIndex, true, false, false, false });
+            }
             /// <summary>Scrolls the rows offset pixels down, no further than the last row at the bottom. Mono's view draws from a first row of its own,
             /// which follows its scroll bar only through the bar's handler (FirstDisplayedScrollingRowIndex just keeps the number), goes back to the top
             /// when the rows are cleared and keeps the offset and the bar's range of before until it is painted: both are set here.</summary>
@@ -578,7 +586,7 @@ namespace DevComponents.DotNetBar.SuperGrid
                 if (primary.EnableCellMerging) ShowMerges();
                 view.ClearSelection();
                 foreach (var r in selected) if (r.ViewRow != null && r.ViewRow.DataGridView == view) r.ViewRow.Selected = true;
-                if (current != null && current.View != null && current.View.Visible) view.CurrentCell = current.View;
+                if (current != null && current.View != null && current.View.Visible) view.MakeCurrent(current.View);
                 // The row that was at the top stays there (or the nearest row shown above it, where it was hidden).
                 while (top != null && !((top as GridRow)?.ViewRow?.DataGridView == view)) top = top.Parent;
                 view.ScrollTo(top == null ? 0 : view.Top(((GridRow)top).ViewRow.Index));
@@ -740,7 +748,7 @@ namespace DevComponents.DotNetBar.SuperGrid
             activating = true;
             try
             {
-                if (c < view.Columns.Count && view.Columns[c].Visible) view.CurrentCell = r.ViewRow.Cells[c];
+                if (c < view.Columns.Count && view.Columns[c].Visible) view.MakeCurrent(r.ViewRow.Cells[c]);
                 Activated(c < r.Cells.Count ? r.Cells[c] : null);
                 r.ViewRow.Selected = true;
             }
