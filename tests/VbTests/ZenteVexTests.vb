@@ -266,6 +266,14 @@ Public Class ZenteVexTests
         End Using
     End Function
 
+    ' The ECU's static table at &H4000 (its start at address 0 of the stand-in's image): each entry a 2-byte variable at &H2000 + 2 * entry.
+    Private Shared Sub EcuStaticTable(ByVal entries As IEnumerable(Of Integer))
+        EcuMemory(0, 4, {0, 0, &H40, 0})
+        For Each entry As Integer In entries
+            EcuMemory(&H4000 + entry * 6, 6, {0, 0, &H20, CByte(entry * 2), 2, 0})
+        Next
+    End Sub
+
     ' Runs a page's command, answering the windows it opens as the user does: the map's name (input boxes) with name,
     ' the save window with the file saved, any question (the profile's, such as a header's update) with No; the messages
     ' closed, each as its title and text (shown run while each is on screen).
@@ -402,9 +410,8 @@ Public Class ZenteVexTests
     <Fact>
     Public Sub OutputDiagnosisSendsTheTestAndReportsItsStatus()
         CreateDevice()
-        EcuMemory(0, 4, {0, 0, &H40, 0})
+        EcuStaticTable(Enumerable.Range(40, 5))
         For entry As Integer = 40 To 44
-            EcuMemory(&H4000 + entry * 6, 6, {0, 0, &H20, CByte(entry * 2), 2, 0})
             EcuMemory(&H2000 + entry * 2, 2, {0, 0})
         Next
         ' Switched on in the settings page, as the Diagnosi menu's entry needs.
@@ -429,10 +436,7 @@ Public Class ZenteVexTests
     <Fact>
     Public Sub LearnPageListsItsResetsAndPositionAndSendsThem()
         CreateDevice()
-        EcuMemory(0, 4, {0, 0, &H40, 0})
-        For entry As Integer = 50 To 53
-            EcuMemory(&H4000 + entry * 6, 6, {0, 0, &H20, CByte(entry * 2), 2, 0})
-        Next
+        EcuStaticTable(Enumerable.Range(50, 4))
         OpenPage(Of ZenteVex.frmSetCom)("settingsmenu", Nothing)._LEARNENABLE_0.Checked = True
         Try
             Dim page As ZenteVex.frmLearn = OpenPage(Of ZenteVex.frmLearn)("learnfunctionsmenu", Nothing)
