@@ -19,7 +19,7 @@ Public Class DeviceMapClass
     Private _extendedName As String = ""
     Private _deviceKey As String = ""
     Private _multiDeviceSpec As String = ""
-    Private _spok() As String = {}
+    Private _spok(30) As String
     Private _memoryMap As DataTable
 
     Public StaticTableStartAddress As New AddressS
