@@ -483,10 +483,15 @@ namespace ZentaRio
                 string gUID3 = Convert.ToString(this.seriesGrid.Rows[rowIndex].Cells["GUIDC"].Value);
                 double minimum = ToDoubleValue(this.seriesGrid.Rows[rowIndex].Cells["MinimumC"].Value);
                 // The cell text is rewritten in the series format before it is stored, so what the
-                // grid shows matches the stored value.
+                // grid shows matches the stored value. The grid's events are kept off while it is
+                // written (unless a caller keeps them off already: the lock does not nest), as Mono
+                // raises CellValueChanged again for an equal text, which would bring this edit back.
                 if (SeriesData.GetMinimum(gUID3) != minimum)
                 {
+                    bool unlocked = GridEventLockCount == 0;
+                    LockSeriesDataGridEvents(true);
                     this.seriesGrid.Rows[rowIndex].Cells["MinimumC"].Value = minimum.ToString(SeriesData.GetFormat(gUID3), CultureInfo.InvariantCulture);
+                    if (unlocked) LockSeriesDataGridEvents(false);
                     SeriesData.SetMinimum(gUID3, minimum);
                     // Assumes the series has an assigned Y axis; unlike the colour path, the index
                     // is not checked for -1 here.
@@ -506,7 +511,10 @@ namespace ZentaRio
                 double maximum = ToDoubleValue(this.seriesGrid.Rows[rowIndex].Cells["MaximumC"].Value);
                 if (SeriesData.GetMaximum(gUID4) != maximum)
                 {
+                    bool unlocked = GridEventLockCount == 0;
+                    LockSeriesDataGridEvents(true);
                     this.seriesGrid.Rows[rowIndex].Cells["MaximumC"].Value = maximum.ToString(SeriesData.GetFormat(gUID4), CultureInfo.InvariantCulture);
+                    if (unlocked) LockSeriesDataGridEvents(false);
                     SeriesData.SetMaximum(gUID4, maximum);
                     int index2 = GetAssignedYAxisIndex(mainChart, gUID4);
                     mainChart.ViewXY.YAxes[index2].Maximum = maximum;

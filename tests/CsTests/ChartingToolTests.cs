@@ -102,6 +102,40 @@ public class ChartingToolTests
     }
 
     [Fact]
+    public void SeriesMaximumTypedInTheChartsGridReachesItsAxis()
+    {
+        Assert.True(Open(WriteMdfLog(), out var sessions, out _));
+        using (var form = new Form())
+        using (var progress = new ProgressBar())
+        {
+            var chart = new ZentaRio.EFIChart(0, ZentaRio.EFIChart.ChartMode.FILEMODE, form, null, new DorroLio.EvmeLor(), progress);
+            form.Controls.Add(chart);
+            try
+            {
+                Assert.True(chart.LoadPartData(form, sessions[0], 0, sessions[0].parti[0], 0, CommonEnums.SIDE.MAIN, false));
+                object Member(string name, params object[] args) => args.Length == 0
+                    ? typeof(ZentaRio.EFIChart).GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(chart)
+                    : typeof(ZentaRio.EFIChart).GetMethod(name, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(chart, args);
+                var grid = (DataGridView)Member("seriesGrid");
+                DataGridViewRow row = null;
+                foreach (DataGridViewRow r in grid.Rows)
+                    if ((string)r.Cells["ChannelNameC"].Value == "EngineSpeed") row = r;
+                string guid = (string)row.Cells["GUIDC"].Value;
+                // The user's edit committed in the cell (ManageSeries' OK writes it the same way): under Mono the
+                // chart's own rewrite of the cell raised its handler again without end (stack overflow).
+                row.Cells["MaximumC"].Value = "2000";
+                var mainChart = (Arction.WinForms.Charting.LightningChartUltimate)Member("mainChart");
+                Assert.Equal(2000, mainChart.ViewXY.YAxes[(int)Member("GetAssignedYAxisIndex", mainChart, guid)].Maximum);
+                Assert.Equal("2000", row.Cells["MaximumC"].Value);
+            }
+            finally
+            {
+                chart.StopWorker2();
+            }
+        }
+    }
+
+    [Fact]
     public void ToConstantSamplingRateAsksItsQuestionOnALogWithUnevenTimes()
     {
         object oldPath = CalneZa.RegistryUtilityModule.GetJalriRiaSettingRegistryValue("Path");
