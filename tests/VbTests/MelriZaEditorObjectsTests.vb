@@ -72,18 +72,8 @@ Public Class MelriZaEditorObjectsTests
         picker.SelezioneOk()
     End Sub
 
-    ' The ECU: static table at &H3000 (its start at address 0); entry 0 (RPM) a byte at &H2000
-    ' holding 42, entry 1 (POT) a byte at &H2001 holding 7 (the device's microchip LSB first). A
-    ' page of the popup's commands, made off line and saved, then opened on line (as /ONLINE opens
-    ' the line): its controls.
+    ' A page of the popup's commands, made off line, then opened on line: its controls.
     Private Shared Function PageOnLine(ByVal ParamArray adds As String()) As List(Of TalvaLor.CtrlWinClass)
-        Using image As New FileStream(Path.Combine(Path.GetTempPath(), "EcbClientDLL-ecu.img"), FileMode.OpenOrCreate, FileAccess.Write, FileShare.ReadWrite)
-            image.Write({0, 0, &H30, 0}, 0, 4)
-            image.Seek(&H2000, SeekOrigin.Begin)
-            image.Write({42, 7}, 0, 2)
-            image.Seek(&H3000, SeekOrigin.Begin)
-            image.Write({0, &H20, 0, 0, 1, 0, 1, &H20, 0, 0, 1, 0}, 0, 12)
-        End Using
         Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
         Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         For Each add As String In adds
@@ -91,6 +81,20 @@ Public Class MelriZaEditorObjectsTests
             page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, 43 + 120 * Array.IndexOf(adds, add), 21, 0))
             AddThroughPicker(page, add, Sub(picker) TickChannel(picker, If(add = "WINEDITOR_POPUP_POT", "POT", "RPM")))
         Next
+        Return OpenedOnLine(slot)
+    End Function
+
+    ' The ECU: static table at &H3000 (its start at address 0); entry 0 (RPM) a byte at &H2000
+    ' holding 42, entry 1 (POT) a byte at &H2001 holding 7 (the device's microchip LSB first). The
+    ' page saved, then opened on line (as /ONLINE opens the line): its controls.
+    Private Shared Function OpenedOnLine(ByVal slot As Integer) As List(Of TalvaLor.CtrlWinClass)
+        Using image As New FileStream(Path.Combine(Path.GetTempPath(), "EcbClientDLL-ecu.img"), FileMode.OpenOrCreate, FileAccess.Write, FileShare.ReadWrite)
+            image.Write({0, 0, &H30, 0}, 0, 4)
+            image.Seek(&H2000, SeekOrigin.Begin)
+            image.Write({42, 7}, 0, 2)
+            image.Seek(&H3000, SeekOrigin.Begin)
+            image.Write({0, &H20, 0, 0, 1, 0, 1, &H20, 0, 0, 1, 0}, 0, 12)
+        End Using
         Dim made As List(Of TalvaLor.CtrlWinClass) = SavedAndOpenedAgain(slot, Sub()
                                                                                   ApplicationRuntime.PollingModule.ConnectToServer(AppContext.AppContext.Devices(0))
                                                                                   MelriZaCommonModule.IsGridVisible = AppContext.AppContext.Devices(0).Connected
@@ -312,6 +316,66 @@ Public Class MelriZaEditorObjectsTests
         ' The same item takes the page back to its controls (then it is closed).
         page.HandlePopupCommand("WINEDITOR_POPUP_SEND_TO_CHART")
         Assert.Equal(MelriZa.DisplayFormStateClass.DISPLAYFORMMODE.MODALITA_COMUNICAZIONE_DISPLAY, MelriZaCommonModule.FormStates(measure.windowindex).Sottomodalita_comunicazione)
+    End Sub
+
+    ' Measures of RPM, each with what its properties window sets on it, on a page opened on line
+    ' and polled; the rights of the interface key (refused by the stand-in) set as a test sets them.
+    Private Shared Function RpmMeasuresOnLine(ByVal ParamArray settings As Action(Of TalvaLor.CtrlWinClass)()) As List(Of TalvaLor.CtrlWinClass)
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        For Each setting As Action(Of TalvaLor.CtrlWinClass) In settings
+            page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, 43 + 120 * Array.IndexOf(settings, setting), 21, 0))
+            AddThroughPicker(page, "WINEDITOR_POPUP_MEASURE", Sub(picker) TickChannel(picker, "RPM"))
+            setting(MelriZaCommonModule.ControlCache(slot).Values.Last())
+        Next
+        Dim made As List(Of TalvaLor.CtrlWinClass) = OpenedOnLine(slot).OrderBy(Function(c) c.posx).ToList()
+        Poll(Function() made.All(Function(c) c.RisultatoUltimaLettura))
+        AccessControl.EditPermissions.CanEdit = True
+        Return made
+    End Function
+
+    ''' <summary>A value typed in a measure's editor (double click, Enter) is written to the ECU as typed, whatever its format, and the next one after it.</summary>
+    <Fact>
+    Public Sub ValueTypedInTheMeasureIsWrittenToTheEcu()
+        Dim measure As TalvaLor.CtrlWinClass = Assert.Single(RpmMeasuresOnLine(Sub(c) c.CustomFormat = "0"))
+        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(measure.windowindex)
+        page.OnValueTextDoubleClick(CType(page.ControlsByKey(measure.MyKeyInCollection), MelriZa.Controllo_tipo_misura).MyValue, EventArgs.Empty)
+        Dim editor As TextBox = page.EditorsByKey(measure.MyKeyInCollection).EditFreedomTextBox
+        ' The format as the properties window sets it.
+        For Each format As String In {"0", "0.0"}
+            measure.CustomFormat = format
+            For Each typed As Byte In {26, 9}
+                editor.Text = CStr(typed)
+                page.OnTextBoxKeyPress(editor, New KeyPressEventArgs(ChrW(Keys.Enter)))
+                Assert.Equal(typed, MelriZaToolBarTests.EcuMemory(&H2000))
+                ' The editor shows the value in the format.
+                Assert.Equal(typed & If(format = "0", "", ".0"), editor.Text)
+            Next
+        Next
+    End Sub
+
+    ''' <summary>A command's picture clicked twice sends its ON value, then its OFF value; one of a bit sequence sets its bits, then clears them.</summary>
+    <Fact>
+    Public Sub CommandClickedTwiceSendsOnThenOff()
+        Dim commands As List(Of TalvaLor.CtrlWinClass) = RpmMeasuresOnLine(Sub(c)
+                                                                               c.CommandEnabled = True : c.CommandValue_ON = "200" : c.CommandValue_OFF = "42" : c.CommandSize = 40
+                                                                           End Sub,
+                                                                           Sub(c)
+                                                                               c.CommandEnabled = True : c.BitSequence = "0,3" : c.CommandSize = 40
+                                                                           End Sub)
+        ' RPM, 42, is the first command's OFF value; of the second's bits 0 and 3, 0 is clear.
+        For Each command As TalvaLor.CtrlWinClass In commands
+            Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(command.windowindex)
+            Dim shown As MelriZa.Controllo_tipo_misura = CType(page.ControlsByKey(command.MyKeyInCollection), MelriZa.Controllo_tipo_misura)
+            For Each sent As Byte In If(command.BitSequence = "", New Byte() {200, 42}, New Byte() {43, 34})
+                ' Each click on the state polled since the last one.
+                Poll(Function() command.RisultatoUltimaLettura)
+                Dim picture As Control = shown.Controls(shown.CommandIndex)
+                AccessControl.EditPermissions.CanEdit = True
+                page.OnCommandImageMouseDown(picture, New MouseEventArgs(MouseButtons.Left, 1, picture.Width \ 2, picture.Height \ 2, 0))
+                Assert.Equal(sent, MelriZaToolBarTests.EcuMemory(&H2000))
+            Next
+        Next
     End Sub
 
     ' The popup's Properties on that object, in edit mode, which the interface permission key

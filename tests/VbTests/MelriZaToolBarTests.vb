@@ -191,7 +191,7 @@ Public Class MelriZaToolBarTests
     End Sub
 
     ' Bytes put into and read from the ECU's memory (the ECU stand-in's image file in the temp folder).
-    Private Shared Function EcuMemory(ByVal address As Long, Optional ByVal bytes() As Byte = Nothing) As Byte
+    Friend Shared Function EcuMemory(ByVal address As Long, Optional ByVal bytes() As Byte = Nothing) As Byte
         Using image As New FileStream(Path.Combine(Path.GetTempPath(), "EcbClientDLL-ecu.img"), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
             image.Seek(address, SeekOrigin.Begin)
             If bytes IsNot Nothing Then image.Write(bytes, 0, bytes.Length) : Return 0

@@ -12,8 +12,8 @@ Public Enum BitOperation
     Clear = 3
     commandnormal = 4
     commandpressed = 5
-    SELECTED_VALUE_CONTROL = 6
-    UNSELECTED_VALUE_CONTROL = 7
+    SELECTED_VALUE_CONTROL = 1
+    UNSELECTED_VALUE_CONTROL = 0
     INVALID_VALUE_CONTROL = 8
 End Enum
 End Namespace

@@ -59,8 +59,9 @@ Namespace VEAXKUri1SumupvQThgK
                 ro1 = ApplicationRuntime.PollingModule.GetCalibrationAddress(AppContext.AppContext.MainForm, writeControl).ReadOnlyAddressValue
             End If
             Dim ScaledValue As Double
-            Dim VariabileValue As String = ""
-            If Me.ConvertInput(writeControl, ComandoIRQ, True, ScaledValue, AddressoutputNO0x, VariabileValue) Then
+            Dim VariabileValue As String = ComandoIRQ
+            If Me.ConvertInput(writeControl, ComandoIRQ, True, ScaledValue, VariabileValue, AddressoutputNO0x) Then
+                AddressoutputNO0x = Mid(AddressoutputNO0x, 3)
                 ' Variable _PPCI_244_ is written without the write-enable bracket. The same test
                 ' guards SCO_DisWren below, so enable and disable always stay paired. The disable
                 ' runs even when the address is not OK.
