@@ -216,8 +216,10 @@ Public Class ZenteVexTests
         device.Tables("MemoryMap").Rows.Add(flash)
         Dim setup As DataRow = device.Tables("MemoryMap").NewRow()
         setup.ItemArray = device.Tables("MemoryMap").Rows(0).ItemArray
-        setup("ID") = "ECF" : setup("CalibrationType") = 3
+        ' The setup area: 256 bytes at 0x9000, its descriptor, and the ECU's reset variable at static table entry 54.
+        setup("ID") = "ECF" : setup("CalibrationType") = 3 : setup("XA_AMMStartAddress") = "0x9000" : setup("XA_AMMStartAddress_PermanentWrite") = "0x9000" : setup("XA_ResetECUAddress") = "*54"
         device.Tables("MemoryMap").Rows.Add(setup)
+        device.Tables("CalibrationTypes").Rows.Add("SETUP", 3, "0x9000")
         ' An output test for the diagnosis page: injectors (ID 1), output 3, command 12; its variables at static table entries 40 to 44.
         Dim test As DataTable = device.Tables.Add("TabDiagOUT")
         For Each column As String In {"ID", "Output", "Command", "CommandOffset", "CommandST", "DiagONTimeBits", "DiagONTimeBitsST", "DiagOFFTimeBits", "DiagOFFTimeBitsST", "DiagTimes", "DiagTimesST", "DiagStatusST", "DiagONTimeRes", "DiagOFFTimeRes", "DiagONTimeMult", "DiagOFFTimeMult"}
@@ -347,6 +349,46 @@ Public Class ZenteVexTests
         Dim saved As String = Path.Combine(start.DataDir, "MAPS", "BACK.TAB")
         Answered(Sub() receive.ReceiveCommand.PerformClick(), "MAP1", saved)
         Assert.Equal(map, File.ReadAllBytes(saved))
+    End Sub
+
+    ''' <summary>
+    ''' Behind the key, with setup maps on: the setup send page shows its Send button, which sends a setup map into the
+    ''' device's setup area and resets the ECU through its reset variable (the stand-in gives back the request, so the
+    ''' reset ends in its message that it failed), written back to 0 after; the page is enabled again, and the receive
+    ''' page reads the map back.
+    ''' </summary>
+    <Fact>
+    Public Sub SetupPageSendsASetupMapAndResetsTheEcuBehindTheKey()
+        CreateDevice()
+        EcuStaticTable({54})
+        Dim map() As Byte = Guid.NewGuid().ToByteArray().Concat(Enumerable.Range(0, 240).Select(Function(i) CByte(i))).ToArray()
+        Directory.CreateDirectory(Path.Combine(start.DataDir, "SETUPMAPS"))
+        File.WriteAllText(Path.Combine(start.DataDir, "SETUPMAPS", "S1.ECF"), String.Concat(Enumerable.Range(0, 16).Select(Function(l) String.Join(" ", map.Skip(l * 16).Take(16)) & vbCrLf)))
+        ' The programmer started on another page, then setup maps switched on, as its settings page does.
+        OpenPage(Of Control)("programmenu", Nothing)
+        PriteVia.StartupModule.SetupMapEnabled = 1
+        Try
+            Dim send As ZenteVex.frmTrasTable = OpenPage(Of ZenteVex.frmTrasTable)("transmitsetupmapmenu", "SETUPMAPS")
+            DongleStartup.CommandFlags.CanSendCalibration = True
+            DongleStartup.CommandFlags.TableBinAllowed = True
+            send.SetupCalibrationList.ClearSelection()
+            send.SetupCalibrationList.Rows(0).Selected = True
+            Assert.True(send.SendSetupCalibration.Visible AndAlso send.SendSetupCalibration.Enabled)
+            Dim reset As New List(Of Integer)
+            Assert.Equal({": Reset della centralina non riuscito."}, Answered(Sub() send.SendSetupCalibration.PerformClick(), "", "", Sub() reset.Add(EcuMemory(&H2000 + 108, 2).Max())))
+            Assert.Equal(map, EcuMemory(&H9000, 256))
+            Assert.Equal({16, 0}, {reset.Single(), CInt(EcuMemory(&H2000 + 108, 2).Max())})
+            Assert.True(send.Enabled)
+
+            Dim receive As ZenteVex.frmReceive = OpenPage(Of ZenteVex.frmReceive)("receivesetupmapmenu", "SETUPMAPS")
+            DongleStartup.CommandFlags.EnableReceiveSetupCalib = True
+            Dim saved As String = Path.Combine(start.DataDir, "SETUPMAPS", "BACK.ECF")
+            Answered(Sub() receive.ReceiveCommand.PerformClick(), "", saved)
+            Assert.Equal(map, File.ReadAllBytes(saved))
+        Finally
+            PriteVia.StartupModule.SetupMapEnabled = 0
+            DongleStartup.CommandFlags.CheckDongle(True) ' the rights back as the key gives them (none), as the next test finds them
+        End Try
     End Sub
 
     ''' <summary>

@@ -584,6 +584,8 @@ Namespace ZenteVex
                     BinariETabelleSplitContainer.Panel1Collapsed = Not _isBinaryDevice
                 ElseIf DeviceGridHelper.PendingShortValue = 2 Then
                     BinariETabelleSplitContainer.Panel1Collapsed = True
+                    ' The calibration lists stay shown (.NET shows Panel2 again when Panel1 collapses; Mono hides both).
+                    BinariETabelleSplitContainer.Panel2Collapsed = False
                     ' Calibration types 1 and 2 collapse Panel2. Any other type collapses Panel1.
                     If DeviceGridHelper.PendingByteValue = 1 Or DeviceGridHelper.PendingByteValue = 2 Then
                         CalibrationSplitContainer.Panel2Collapsed = True
