@@ -6,6 +6,7 @@ Imports EctAppLauncher
 Imports ProfileManagement
 Imports WorkspaceFiles
 Imports Resources2
+Imports CalibrationEditing
 Imports RemoteDeviceManagementInterface
 Imports Xunit
 
@@ -197,6 +198,66 @@ Public Class MainMenuTests
         System.IO.File.WriteAllText(other, System.IO.File.ReadAllText(file).Replace(">" & MainMenuStartup.CurrentProfileName & "<", ">NOSUCHPROFILE<"))
         MainMenuStart.AnswerNextDialog("Yes")
         Assert.False(WorkspaceManager.ValidateWorkspaceFile(other))
+    End Sub
+
+    ''' <summary>
+    ''' A calibration the editor (client 2) opens is listed under Calibrations being edited: its Save writes the table read
+    ''' from the ECU into the file named in the save window, with the type's extension; a change the editor reports is
+    ''' undone from the menu, its old byte put back into the ECU; the editor's release removes it and hides the menu.
+    ''' </summary>
+    <Fact>
+    Public Sub ACalibrationBeingEditedIsSavedUndoneAndReleased()
+        MainMenuWorkspaceTests.WriteNamedEngine(start.DataDir)
+        MainMenuStartup.CalibrationEditor = New TalvaLor.CalibrationModifier(MainMenuStartup.RemoteDeviceManager, WindowStateNotifier.WindowNotifier.GetMainMenuManagerName(), 2)
+        ZenteVexTests.EcuMemory(&H1000, 16, Guid.NewGuid().ToByteArray())
+        Dim edit As New EvneZa.PassaggioDatiEditazioneCalibrazione With {.FullDeviceName = "ENGINE".ToCharArray, .Descriptor = "MAIN".ToCharArray, .CalibrationType = 1, .CalibrationIndex1based = 1,
+            .CalibrationStartAddress = &H1000, .CalibrationSize = 256, .DD_PageSize = 1, .ECTModifierClientID = 2, .ECTObjectGUID = "EDITOR".ToCharArray}
+        CalibrationEditorModule.Sessions.Clear()
+        CalibrationEditorModule.RegisterEdit(edit)
+        Dim menu As ToolStripMenuItem = CType(CType(GetType(MainMenuStartup).Assembly.GetType("My.MyProject").GetProperty("Forms", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), Object).MainMenuForm, MainMenuForm).CalibrationsBeingEdited
+        Assert.True(menu.Available)
+        Dim session As ToolStripMenuItem = menu.DropDownItems.OfType(Of ToolStripMenuItem).Single(Function(i) CStr(i.Tag) = CalibrationEditorModule.Sessions(0).GetKey())
+
+        Dim saved As String = Path.Combine(start.DataDir, "SAVED")
+        ZenteVexTests.Answered(Sub() session.DropDownItems(0).PerformClick(), "", saved)
+        Dim file As New DataSet
+        file.ReadXml(saved & ".TABX")
+        Assert.Equal(ZenteVexTests.EcuMemory(&H1000, 256), Convert.FromBase64String(CStr(file.Tables("CDFA").Rows(0)("Data"))))
+
+        ' The editor writes 9 over byte 3's 7 and tells the main menu.
+        ZenteVexTests.EcuMemory(&H1003, 1, {9})
+        CalibrationEditorModule.RecordChange(edit, {New EvneZa.ModifiedByteInfo With {.offset = 3, .valueBefore = 7, .valueAfter = 9}})
+        session.DropDownItems(2).PerformClick()
+        Assert.Equal(7, ZenteVexTests.EcuMemory(&H1003, 1)(0))
+
+        ZenteVexTests.Answered(Sub() CalibrationEditorModule.ReleaseEdit(edit, False), "", "")
+        Assert.Empty(CalibrationEditorModule.Sessions)
+        Assert.False(menu.Available)
+    End Sub
+
+    ''' <summary>
+    ''' A setup calibration changed in the editor and left by it: the main menu's sync asks to reset the ECU (Yes), writes the
+    ''' request (&amp;H10) to its reset variable and says whole that the ECU did not answer it (the stand-in gives the request back).
+    ''' </summary>
+    <Fact>
+    Public Sub AChangedSetupCalibrationLeftByItsEditorResetsTheEcu()
+        MainMenuWorkspaceTests.WriteNamedEngine(start.DataDir)
+        ZenteVexTests.EcuStaticTable({60})
+        MainMenuStartup.CalibrationEditor = New TalvaLor.CalibrationModifier(MainMenuStartup.RemoteDeviceManager, WindowStateNotifier.WindowNotifier.GetMainMenuManagerName(), 2)
+        Dim edit As New EvneZa.PassaggioDatiEditazioneCalibrazione With {.FullDeviceName = "ENGINE".ToCharArray, .Descriptor = "SETUP".ToCharArray, .CalibrationType = 3, .CalibrationIndex1based = 1,
+            .CalibrationStartAddress = &H1000, .CalibrationSize = 256, .ECTModifierClientID = 2, .ECTObjectGUID = "EDITOR".ToCharArray}
+        CalibrationEditorModule.Sessions.Clear()
+        CalibrationEditorModule.RegisterEdit(edit)
+        CalibrationEditorModule.RecordChange(edit, Nothing)
+        Dim written As New List(Of Integer)
+        Dim messages As List(Of String) = ZenteVexTests.Answered(Sub() CalibrationEditorModule.ReleaseEdit(edit, False), "", "",
+            Sub()
+                written.Add(ZenteVexTests.EcuMemory(&H2000 + 120, 2).Max())
+                If written.Count = 1 Then Application.OpenForms.Cast(Of Form).Last(Function(f) f.Modal).DialogResult = DialogResult.Yes
+            End Sub)
+        Assert.Equal({0, &H10}, written)
+        Assert.Equal(2, messages.Count)
+        Assert.Contains(messages(1), {"ECT Main Menu: Reset della centralina non riuscito.", "ECT Main Menu: The ECU reset failed."})
     End Sub
 
     <Fact>

@@ -69,19 +69,24 @@ Public Class MainMenuWorkspaceTests
         Assert.Equal(1, CalibrationEditorModule.Sessions(0).GetPendingCount())
     End Sub
 
-    <Fact>
-    Public Sub AChangedCalibrationLeftByItsEditorOffersToRenameItsTable()
-        ' The device: its main calibration (256 bytes at &H1000) holds its name, 10 bytes at offset 16 (the Type 50 value).
+    ' The device ENGINE: its main calibration (256 bytes at &H1000) holds its name, 10 bytes at offset 16 (the Type 50 value).
+    ' The line to the ECU stand-in and the lines the start lists; the ECU's static table at &H4000 (its start at address
+    ' 0 of the stand-in's image file) and the table's name in its memory.
+    Friend Shared Sub WriteNamedEngine(ByVal dataDir As String)
         Dim device As New DataSet
-        device.ReadXml(Path.Combine(start.DataDir, "Templates", "template.XML"), XmlReadMode.ReadSchema)
+        device.ReadXml(Path.Combine(dataDir, "Templates", "template.XML"), XmlReadMode.ReadSchema)
         Dim name As DataRow = device.Tables("CalibrationValues").NewRow()
         name("CalibrationTypeID") = "MAIN" : name("Type") = 50 : name("OffsetByte") = 16 : name("NByte") = 10
         device.Tables("CalibrationValues").Rows.Add(name)
-        Directory.CreateDirectory(Path.Combine(start.DataDir, "DEVICE", "ENGINE.DEV"))
-        device.WriteXml(Path.Combine(start.DataDir, "DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
+        ' Its setup calibration (type 3), whose ECU reset is the variable of static table entry 60.
+        Dim setup As DataRow = device.Tables("MemoryMap").NewRow()
+        setup.ItemArray = device.Tables("MemoryMap").Rows(0).ItemArray
+        setup("Counter") = 2 : setup("CalibrationType") = 3 : setup("XA_ResetECUAddress") = "*60"
+        device.Tables("MemoryMap").Rows.Add(setup)
+        device.Tables("CalibrationTypes").Rows.Add("SETUP", 3, "0x1000")
+        Directory.CreateDirectory(Path.Combine(dataDir, "DEVICE", "ENGINE.DEV"))
+        device.WriteXml(Path.Combine(dataDir, "DEVICE", "ENGINE.DEV", "ENGINE.XML"), XmlWriteMode.WriteSchema)
         MainMenuStartup.SharedData.LoadDeviceList(Nothing, MainMenuStartup.RemoteDeviceManager, MainMenuStartup.DeviceAlterMode, "TEST", False, True, False)
-        ' The line to the ECU stand-in and the lines the start lists; the ECU's static table at &H4000 (its start at address
-        ' 0 of the stand-in's image file) and the table's name in its memory.
         MainMenuStartup.ServerNodes = TalvaLor.EvneZa.GetIps(False)
         MainMenuStartup.ExtraFilePaths = New List(Of String) From {"CAN", "K-LINE", "ETHERNET"}
         Using image As New FileStream(Path.Combine(Path.GetTempPath(), "EcbClientDLL-ecu.img"), FileMode.OpenOrCreate, FileAccess.Write, FileShare.ReadWrite)
@@ -89,6 +94,11 @@ Public Class MainMenuWorkspaceTests
             image.Seek(&H1010, SeekOrigin.Begin)
             image.Write(Text.Encoding.ASCII.GetBytes("MAP7 10:15"), 0, 10)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub AChangedCalibrationLeftByItsEditorOffersToRenameItsTable()
+        WriteNamedEngine(start.DataDir)
 
         ' The calibration editor (client 2) opens the calibration and changes it; the session's sync with the ECU, as its leaving runs it.
         Dim edit As New EvneZa.PassaggioDatiEditazioneCalibrazione With {.FullDeviceName = "ENGINE".ToCharArray, .Descriptor = "MAIN".ToCharArray, .CalibrationType = 1, .CalibrationIndex1based = 1,

@@ -256,7 +256,7 @@ Public Class ZenteVexTests
     End Function
 
     ' The ECU stand-in's memory (its image file in the temp folder): count bytes read at address, or bytes written there.
-    Private Shared Function EcuMemory(ByVal address As Long, ByVal count As Integer, Optional ByVal bytes() As Byte = Nothing) As Byte()
+    Friend Shared Function EcuMemory(ByVal address As Long, ByVal count As Integer, Optional ByVal bytes() As Byte = Nothing) As Byte()
         Using image As New FileStream(Path.Combine(Path.GetTempPath(), "EcbClientDLL-ecu.img"), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
             image.Seek(address, SeekOrigin.Begin)
             If bytes IsNot Nothing Then image.Write(bytes, 0, bytes.Length) : Return bytes
@@ -267,7 +267,7 @@ Public Class ZenteVexTests
     End Function
 
     ' The ECU's static table at &H4000 (its start at address 0 of the stand-in's image): each entry a 2-byte variable at &H2000 + 2 * entry.
-    Private Shared Sub EcuStaticTable(ByVal entries As IEnumerable(Of Integer))
+    Friend Shared Sub EcuStaticTable(ByVal entries As IEnumerable(Of Integer))
         EcuMemory(0, 4, {0, 0, &H40, 0})
         For Each entry As Integer In entries
             EcuMemory(&H4000 + entry * 6, 6, {0, 0, &H20, CByte(entry * 2), 2, 0})
@@ -277,7 +277,7 @@ Public Class ZenteVexTests
     ' Runs a page's command, answering the windows it opens as the user does: the map's name (input boxes) with name,
     ' the save window with the file saved, any question (the profile's, such as a header's update) with No; the messages
     ' closed, each as its title and text (shown run while each is on screen).
-    Private Shared Function Answered(ByVal command As Action, ByVal name As String, ByVal saved As String, Optional ByVal shown As Action = Nothing) As List(Of String)
+    Friend Shared Function Answered(ByVal command As Action, ByVal name As String, ByVal saved As String, Optional ByVal shown As Action = Nothing) As List(Of String)
         Dim messages As New List(Of String)
         Dim answer As New Timer With {.Interval = 200}
         AddHandler answer.Tick, Sub()
@@ -446,7 +446,7 @@ Public Class ZenteVexTests
             ' Without the key the button sends nothing (it connects and takes the device first); behind it, what it runs.
             Assert.Empty(Answered(Sub() page.CMD1.PerformClick(), "", ""))
             Dim written As New List(Of Integer)
-            Assert.Equal({": Azzeramento dell'apprendimento non confermato dalla centralina ( 1)."}, Answered(Sub() page.reset_Learn("XA_ResetFuelLearnAddress"), "", "", Sub() written.Add(EcuMemory(&H2000 + 100, 2).Max())))
+            Assert.Equal({": Azzeramento dell'apprendimento non confermato dalla centralina."}, Answered(Sub() page.reset_Learn("XA_ResetFuelLearnAddress"), "", "", Sub() written.Add(EcuMemory(&H2000 + 100, 2).Max())))
             Assert.Equal({": Minimo non appreso: la centralina non l'ha confermato."}, Answered(Sub() page.ok_apprendimento_minimo("XA_ThrottlePositionLearnAddress"), "", "", Sub() written.Add(EcuMemory(&H2000 + 106, 2).Max())))
             Assert.Equal({3, 1}, written)
         Finally
