@@ -5,7 +5,15 @@
  * 0); the static-table start address is the 32-bit word, most significant byte first, at image
  * address 0 (0 there means no table); every CAN frame sent is answered by one frame with the same
  * data on the answer id the interface was set to; the permission key read is all zeros: it grants
- * nothing. Only the ecbObj_ functions that SyneBex and CtrlWinClass declare are here. */
+ * nothing. The ECU is off while the file <temp>/EcbClientDLL-ecu.off exists (the operator's switch):
+ * it then answers nothing. Seen off and then on again, it starts in its kernel, which takes the
+ * programmer's frames instead of echoing them: it sends its power-on frame (5) each time it is read
+ * until the programming starts (FF AA 2A 55 AA 5A), which it acknowledges (the flash erased) with 6, takes the start address and size
+ * (8 bytes: address, 0, 3-byte size; after the acknowledgement 2 bytes: size, or 6: 3-byte address
+ * and size), writes the data frames into the image from that address and answers the 16-bit sum of
+ * the bytes received, most significant byte first, once the size is reached (after each data block
+ * while it has none); then the application runs again.
+ * Only the ecbObj_ functions that SyneBex and CtrlWinClass declare are here. */
 #include <arpa/inet.h>
 #include <fcntl.h>
 #include <netinet/in.h>
@@ -27,6 +35,8 @@ static char server_ip[64];
 static unsigned int answer_id;
 static can_pkt queue[256];
 static int q_head, q_count;
+static int seen_off, kernel;
+static unsigned int kernel_addr, kernel_size, kernel_count, kernel_sum;
 
 static const char *temp_dir(void) { const char *t = getenv("TMPDIR"); return (t && *t) ? t : "/tmp"; }
 
@@ -38,10 +48,18 @@ static int open_image(void) {
     return open(path, O_RDWR | O_CREAT, 0666);
 }
 
+static int powered(void) {
+    char path[512];
+    temp_path(path, sizeof path, "EcbClientDLL-ecu.off");
+    if (access(path, F_OK) != 0) return 1;
+    seen_off = 1;
+    return 0;
+}
+
 static byte image_io(unsigned int address, byte *buffer, int length, int write) {
     int fd;
     ssize_t done;
-    if (!connected || length <= 0) { last_error = -1; return 0; }
+    if (!connected || length <= 0 || !powered()) { last_error = -1; return 0; }
     fd = open_image();
     if (fd < 0) { last_error = -2; return 0; }
     if (write) done = pwrite(fd, buffer, length, address);
@@ -70,6 +88,33 @@ static void answer(const byte *data, int length) {
     }
 }
 
+/* The kernel's side of the programming: a frame of the programmer, or (data) a block of its data. */
+static void kernel_frame(const byte *b, int n, int data) {
+    static const byte start[6] = {0xFF, 0xAA, 0x2A, 0x55, 0xAA, 0x5A};
+    byte ack = 6, sum[2];
+    int i;
+    if (data) {
+        image_io(kernel_addr + kernel_count, (byte *)b, n, 1);
+        for (i = 0; i < n; i++) kernel_sum += b[i];
+        kernel_count += n;
+        if (kernel_count < kernel_size) return;
+        sum[0] = (kernel_sum >> 8) & 0xFF;
+        sum[1] = kernel_sum & 0xFF;
+        answer(sum, 2);
+        if (kernel_size) kernel = 0;
+    } else if (n >= 6 && memcmp(b, start, 6) == 0) {
+        kernel = 2;
+        answer(&ack, 1);
+    }
+    else if (n == 8) {
+        kernel_addr = ((unsigned int)b[0] << 24) | (b[1] << 16) | (b[2] << 8) | b[3];
+        kernel_size = (b[5] << 16) | (b[6] << 8) | b[7];
+    } else if (n == 6) {
+        kernel_addr = (b[0] << 16) | (b[1] << 8) | b[2];
+        kernel_size = (b[3] << 16) | (b[4] << 8) | b[5];
+    } else if (n == 2) kernel_size = (b[0] << 8) | b[1];
+}
+
 byte ecbObj_openCommunication(const char *ipAddress, unsigned short port) {
     struct sockaddr_in a;
     int s = socket(AF_INET, SOCK_DGRAM, 0);
@@ -85,7 +130,7 @@ byte ecbObj_openCommunication(const char *ipAddress, unsigned short port) {
     return connected;
 }
 
-byte ecbObj_closeCommunication(void) { connected = 0; q_count = 0; return 1; }
+byte ecbObj_closeCommunication(void) { connected = 0; q_count = 0; kernel = 0; return 1; }
 byte ecbObj_isConnected(void) { return connected; }
 byte ecbObj_interfaceIsPresent(void) { return connected; }
 
@@ -221,7 +266,14 @@ byte ecbObj_letturaDatiConsistentiFinestreAttiveWithMaskCan(var_location *varLoc
 }
 
 byte ecbObj_readCanPkt(can_pkt *canpkt) {
+    byte on = 5;
     if (!connected) return 0;
+    if (seen_off && powered()) {
+        seen_off = 0;
+        kernel = 1;
+        kernel_addr = kernel_size = kernel_count = kernel_sum = 0;
+    }
+    if (kernel == 1 && q_count == 0) answer(&on, 1);
     if (q_count == 0) {
         memset(canpkt, 0, sizeof *canpkt);
         canpkt->idr[0] = -1;
@@ -236,7 +288,8 @@ byte ecbObj_readCanPkt(can_pkt *canpkt) {
 byte ecbObj_scritturaPacchettoCan(byte idCANBase, byte comandoLunghezza, int lunghezza, byte *buffer) {
     (void)idCANBase; (void)comandoLunghezza;
     if (!connected) return 0;
-    answer(buffer, lunghezza);
+    if (kernel) kernel_frame(buffer, lunghezza, 0);
+    else answer(buffer, lunghezza);
     return 1;
 }
 
@@ -250,6 +303,7 @@ byte ecbObj_writeBufferToCAN(int id, byte extendedIdFlag, byte *buffer, int lung
 byte ecbObj_sendCanPkts(byte idCANBase, int sizeBuff, byte *buffer, byte flags) {
     (void)idCANBase; (void)flags;
     if (!connected) return 0;
-    answer(buffer, sizeBuff);
+    if (kernel) kernel_frame(buffer, sizeBuff, 1);
+    else answer(buffer, sizeBuff);
     return 1;
 }

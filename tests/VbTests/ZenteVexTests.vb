@@ -190,9 +190,9 @@ Public Class ZenteVexTests
     End Sub
 
     ' A device made by the device manager (/CREATE: the template's main calibration area, TAB, 256 bytes at
-    ' 0x1000), with its main descriptor and a flash area for firmware (a CRP package's device) added, as the device editor
-    ' adds them; the device list made again.
-    Private Sub CreateDevice()
+    ' 0x1000), with its main descriptor and flash areas for firmware (sent through the kernel, and a CRP package's) added,
+    ' as the device editor adds them; the device list made again.
+    Friend Sub CreateDevice()
         If Directory.Exists(Path.Combine(start.DataDir, "DEVICE", "ENGINE.DEV")) Then Exit Sub
         ' The device manager runs from the data folder's Bin (a link, taken away again: the main menu's tests find no tool there).
         Process.Start("ln", "-s """ & BinDir & """ """ & Path.Combine(start.DataDir, "Bin") & """").WaitForExit()
@@ -210,6 +210,12 @@ Public Class ZenteVexTests
         Dim learn As DataRow = device.Tables("MemoryMap").Rows(0)
         learn("LearnEnable") = True : learn("XA_ResetFuelLearnAddress") = "*50" : learn("XA_ResetBoostLearnAddress") = "*51"
         learn("XA_ResetKnockLearnAddress") = "*52" : learn("XA_ThrottlePositionLearnAddress") = "*53"
+        ' The firmware (.BIN) sent through the kernel (route 1): its start 0x8000 and its size sent, at most 4096 bytes.
+        Dim kernel As DataRow = device.Tables("MemoryMap").NewRow()
+        kernel.ItemArray = device.Tables("MemoryMap").Rows(0).ItemArray
+        kernel("ID") = "BIN" : kernel("ToDeviceVia") = 1 : kernel("CalibrationType") = 0 : kernel("Counter") = 3 : kernel("LearnEnable") = False
+        kernel("XA_FlashStartAddress") = "0x8000" : kernel("MaxSize") = 4096 : kernel("SendStartAddressAndSize") = 1
+        device.Tables("MemoryMap").Rows.Add(kernel)
         Dim flash As DataRow = device.Tables("MemoryMap").NewRow()
         flash.ItemArray = device.Tables("MemoryMap").Rows(0).ItemArray
         flash("ID") = "BIN" : flash("ToDeviceVia") = 2 : flash("CalibrationType") = 0 : flash("Counter") = 2 : flash("FlashCodeStart") = &H8000 : flash("FlashCodeSize") = 4096
@@ -232,7 +238,7 @@ Public Class ZenteVexTests
     ' The programmer started in this process as its start makes it (its window, the device list, the line to the
     ' ECU stand-in), once; then the page of the menu key opened and the folder typed in its address box and Enter.
     Private Shared programmerStarted As Boolean
-    Private Shared Function OpenPage(Of T As Control)(ByVal key As String, ByVal folder As String) As T
+    Friend Shared Function OpenPage(Of T As Control)(ByVal key As String, ByVal folder As String) As T
         If Not programmerStarted Then
             programmerStarted = True
             PriteVia.StartupModule.ServerNodes = TalvaLor.EvneZa.GetIps(False)
@@ -256,7 +262,7 @@ Public Class ZenteVexTests
     End Function
 
     ' The ECU stand-in's memory (its image file in the temp folder): count bytes read at address, or bytes written there.
-    Private Shared Function EcuMemory(ByVal address As Long, ByVal count As Integer, Optional ByVal bytes() As Byte = Nothing) As Byte()
+    Friend Shared Function EcuMemory(ByVal address As Long, ByVal count As Integer, Optional ByVal bytes() As Byte = Nothing) As Byte()
         Using image As New FileStream(Path.Combine(Path.GetTempPath(), "EcbClientDLL-ecu.img"), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
             image.Seek(address, SeekOrigin.Begin)
             If bytes IsNot Nothing Then image.Write(bytes, 0, bytes.Length) : Return bytes
@@ -277,7 +283,7 @@ Public Class ZenteVexTests
     ' Runs a page's command, answering the windows it opens as the user does: the map's name (input boxes) with name,
     ' the save window with the file saved, any question (the profile's, such as a header's update) with No; the messages
     ' closed, each as its title and text (shown run while each is on screen).
-    Private Shared Function Answered(ByVal command As Action, ByVal name As String, ByVal saved As String, Optional ByVal shown As Action = Nothing) As List(Of String)
+    Friend Shared Function Answered(ByVal command As Action, ByVal name As String, ByVal saved As String, Optional ByVal shown As Action = Nothing) As List(Of String)
         Dim messages As New List(Of String)
         Dim answer As New Timer With {.Interval = 200}
         AddHandler answer.Tick, Sub()
