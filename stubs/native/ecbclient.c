@@ -8,11 +8,12 @@
  * nothing. The ECU is off while the file <temp>/EcbClientDLL-ecu.off exists (the operator's switch):
  * it then answers nothing. Seen off and then on again, it starts in its kernel, which takes the
  * programmer's frames instead of echoing them: it sends its power-on frame (5) each time it is read
- * until the programming starts (FF AA 2A 55 AA 5A), which it acknowledges (the flash erased) with 6, takes the start address and size
- * (8 bytes: address, 0, 3-byte size; after the acknowledgement 2 bytes: size, or 6: 3-byte address
- * and size), writes the data frames into the image from that address and answers the 16-bit sum of
- * the bytes received, most significant byte first, once the size is reached (after each data block
- * while it has none); then the application runs again.
+ * until the programming starts (FF AA 2A 55 AA 5A), which it acknowledges (the flash erased) with
+ * 6; it takes the start address and size (8 bytes: address, 0, 3-byte size; after the
+ * acknowledgement 2 bytes: size, or 6: 3-byte address and size), writes the data frames into the
+ * image from that address and answers the 16-bit sum of the bytes received, most significant byte
+ * first, once the size is reached (after each data block while it has none); then the application
+ * runs again.
  * Only the ecbObj_ functions that SyneBex and CtrlWinClass declare are here. */
 #include <arpa/inet.h>
 #include <fcntl.h>
@@ -105,8 +106,7 @@ static void kernel_frame(const byte *b, int n, int data) {
     } else if (n >= 6 && memcmp(b, start, 6) == 0) {
         kernel = 2;
         answer(&ack, 1);
-    }
-    else if (n == 8) {
+    } else if (n == 8) {
         kernel_addr = ((unsigned int)b[0] << 24) | (b[1] << 16) | (b[2] << 8) | b[3];
         kernel_size = (b[5] << 16) | (b[6] << 8) | b[7];
     } else if (n == 6) {

@@ -218,7 +218,7 @@ Public Class ZenteVexTests
         device.Tables("MemoryMap").Rows.Add(kernel)
         Dim flash As DataRow = device.Tables("MemoryMap").NewRow()
         flash.ItemArray = device.Tables("MemoryMap").Rows(0).ItemArray
-        flash("ID") = "BIN" : flash("ToDeviceVia") = 2 : flash("CalibrationType") = 0 : flash("Counter") = 2 : flash("FlashCodeStart") = &H8000 : flash("FlashCodeSize") = 4096
+        flash("ID") = "FW" : flash("ToDeviceVia") = 2 : flash("CalibrationType") = 0 : flash("Counter") = 2 : flash("FlashCodeStart") = &H8000 : flash("FlashCodeSize") = 4096
         device.Tables("MemoryMap").Rows.Add(flash)
         Dim setup As DataRow = device.Tables("MemoryMap").NewRow()
         setup.ItemArray = device.Tables("MemoryMap").Rows(0).ItemArray
