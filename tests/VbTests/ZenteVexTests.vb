@@ -190,9 +190,9 @@ Public Class ZenteVexTests
     End Sub
 
     ' A device made by the device manager (/CREATE: the template's main calibration area, TAB, 256 bytes at
-    ' 0x1000), with its main descriptor and a flash area for firmware (a CRP package's device) added, as the device editor
-    ' adds them; the device list made again.
-    Private Sub CreateDevice()
+    ' 0x1000), with its main descriptor and flash areas for firmware (sent through the kernel, and a CRP package's) added,
+    ' as the device editor adds them; the device list made again.
+    Friend Sub CreateDevice()
         If Directory.Exists(Path.Combine(start.DataDir, "DEVICE", "ENGINE.DEV")) Then Exit Sub
         ' The device manager runs from the data folder's Bin (a link, taken away again: the main menu's tests find no tool there).
         Process.Start("ln", "-s """ & BinDir & """ """ & Path.Combine(start.DataDir, "Bin") & """").WaitForExit()
@@ -210,9 +210,15 @@ Public Class ZenteVexTests
         Dim learn As DataRow = device.Tables("MemoryMap").Rows(0)
         learn("LearnEnable") = True : learn("XA_ResetFuelLearnAddress") = "*50" : learn("XA_ResetBoostLearnAddress") = "*51"
         learn("XA_ResetKnockLearnAddress") = "*52" : learn("XA_ThrottlePositionLearnAddress") = "*53"
+        ' The firmware (.BIN) sent through the kernel (route 1): its start 0x8000 and its size sent, at most 4096 bytes.
+        Dim kernel As DataRow = device.Tables("MemoryMap").NewRow()
+        kernel.ItemArray = device.Tables("MemoryMap").Rows(0).ItemArray
+        kernel("ID") = "BIN" : kernel("ToDeviceVia") = 1 : kernel("CalibrationType") = 0 : kernel("Counter") = 3 : kernel("LearnEnable") = False
+        kernel("XA_FlashStartAddress") = "0x8000" : kernel("MaxSize") = 4096 : kernel("SendStartAddressAndSize") = 1
+        device.Tables("MemoryMap").Rows.Add(kernel)
         Dim flash As DataRow = device.Tables("MemoryMap").NewRow()
         flash.ItemArray = device.Tables("MemoryMap").Rows(0).ItemArray
-        flash("ID") = "BIN" : flash("ToDeviceVia") = 2 : flash("CalibrationType") = 0 : flash("Counter") = 2 : flash("FlashCodeStart") = &H8000 : flash("FlashCodeSize") = 4096
+        flash("ID") = "FW" : flash("ToDeviceVia") = 2 : flash("CalibrationType") = 0 : flash("Counter") = 2 : flash("FlashCodeStart") = &H8000 : flash("FlashCodeSize") = 4096
         device.Tables("MemoryMap").Rows.Add(flash)
         Dim setup As DataRow = device.Tables("MemoryMap").NewRow()
         setup.ItemArray = device.Tables("MemoryMap").Rows(0).ItemArray
@@ -234,7 +240,7 @@ Public Class ZenteVexTests
     ' The programmer started in this process as its start makes it (its window, the device list, the line to the
     ' ECU stand-in), once; then the page of the menu key opened and the folder typed in its address box and Enter.
     Private Shared programmerStarted As Boolean
-    Private Shared Function OpenPage(Of T As Control)(ByVal key As String, ByVal folder As String) As T
+    Friend Shared Function OpenPage(Of T As Control)(ByVal key As String, ByVal folder As String) As T
         If Not programmerStarted Then
             programmerStarted = True
             PriteVia.StartupModule.ServerNodes = TalvaLor.EvneZa.GetIps(False)
