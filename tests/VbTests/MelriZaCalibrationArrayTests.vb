@@ -19,14 +19,15 @@ Public Class MelriZaCalibrationArrayTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        AccessControl.EditPermissions.CanEdit = False
         ApplicationRuntime.PollingModule.StopCommunication()
         AppContext.AppContext.LanguageData.Reset()
         MelriZaDisplayTests.ClosePages()
         Environment.CurrentDirectory = Path.GetDirectoryName(folder)
     End Sub
 
-    <Fact>
-    Public Sub MapShowsItsValuesInTheGridAndThe3dSurface()
+    ' The map M1 on a page, loaded as the program loads it, a step a call.
+    Private Function OpenMap() As MelriZa.Controllo_tipo_CalibrationArray
         ' The calibration editor's test device: a 2 x 3 map of bytes in the table at &H1000.
         Directory.CreateDirectory("Templates")
         File.Copy(Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "Templates", "template.XML"), Path.Combine("Templates", "template.XML"))
@@ -92,11 +93,16 @@ Public Class MelriZaCalibrationArrayTests
         Dim editor As MelriZa.Controllo_tipo_CalibrationArray = page.GetCalibrationArray(map.MyKeyInCollection, found)
         Assert.True(found)
 
-        ' Loaded as the program loads it, a step a call, then shown in 3D.
         For tick As Integer = 1 To 5
             editor.Ricaricami()
             If editor.Stability = CalneZa.ECTConst.ArrayStabilitylevels.RUNNING Then Exit For
         Next
+        Return editor
+    End Function
+
+    <Fact>
+    Public Sub MapShowsItsValuesInTheGridAndThe3dSurface()
+        Dim editor As MelriZa.Controllo_tipo_CalibrationArray = OpenMap()
         ' The grid: the first break points over the columns, the second ones on the rows.
         Assert.Equal({"10", "20", "30"}, editor.Grid_New.Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.HeaderText).ToArray())
         Assert.Equal({"1", "2", "3", "4", "5", "6"}, editor.Grid_New.Rows.Cast(Of DataGridViewRow).SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell).Select(Function(c) CStr(c.Value))).ToArray())
@@ -111,5 +117,43 @@ Public Class MelriZaCalibrationArrayTests
         Assert.Equal({3, 2}, {surface.Data.GridSizeX, surface.Data.GridSizeZ})
         Assert.Equal({1.0, 6.0}, {surface.Data.GetDoubleValue(0, 0), surface.Data.GetDoubleValue(2, 1)})
         Assert.True(editor.Chart3d.Height > 1)
+    End Sub
+
+    ''' <summary>The byte at the address in the ECU stand-in's memory.</summary>
+    Private Shared Function EcuByte(ByVal address As Integer) As Byte
+        Using image As New FileStream(Path.Combine(Path.GetTempPath(), "EcbClientDLL-ecu.img"), FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+            image.Seek(address, SeekOrigin.Begin)
+            Return CByte(image.ReadByte())
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub AValueTypedOnACellsDoubleClickIsWrittenToTheEcu()
+        Dim editor As MelriZa.Controllo_tipo_CalibrationArray = OpenMap()
+        AccessControl.EditPermissions.CanEdit = True
+        editor.Grid_New.CurrentCell = editor.Grid_New.Rows(0).Cells(0)
+        Dim answer As New Timer With {.Interval = 100}
+        AddHandler answer.Tick, Sub()
+                                    For Each box As CalneZa.frmCustomInputBox In Application.OpenForms.OfType(Of CalneZa.frmCustomInputBox)().ToList()
+                                        answer.Stop()
+                                        box.Controls.Find("Testo", True)(0).Text = "9"
+                                        CType(box.Controls.Find("_comandi_0", True)(0), Button).PerformClick()
+                                    Next
+                                End Sub
+        answer.Start()
+        GetType(DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(editor.Grid_New, {New DataGridViewCellEventArgs(0, 0)})
+        answer.Stop()
+        Assert.Equal("9", CStr(editor.Grid_New.Rows(0).Cells(0).Value))
+        Assert.Equal(9, EcuByte(&H1007))
+    End Sub
+
+    <Fact>
+    Public Sub StepUpOnACellIsWrittenToTheEcu()
+        Dim editor As MelriZa.Controllo_tipo_CalibrationArray = OpenMap()
+        AccessControl.EditPermissions.CanEdit = True
+        editor.Grid_New.CurrentCell = editor.Grid_New.Rows(0).Cells(0)
+        GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(editor.ToolStripVettore, {New ToolStripItemClickedEventArgs(editor.ToolStripVettore.Items("BUTTON01"))})
+        Assert.Equal("2", CStr(editor.Grid_New.Rows(0).Cells(0).Value))
+        Assert.Equal(2, EcuByte(&H1007))
     End Sub
 End Class

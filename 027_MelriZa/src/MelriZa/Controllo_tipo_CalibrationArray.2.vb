@@ -61,8 +61,9 @@ Partial Public Class Controllo_tipo_CalibrationArray
 
         If Stability = ECTConst.ArrayStabilitylevels.STATIC_OFF Then
             ' STATIC_OFF starts from an empty display buffer, which is sized again once the grid
-            ' columns are built.
+            ' columns are built. The partial files' other names for it are pointed at it.
             VETTORE_VISUALIZZATO = New ContenutoArray(0)
+            DevVar = VETTORE_VISUALIZZATO : mArrayContent = VETTORE_VISUALIZZATO : miov = VETTORE_VISUALIZZATO : _arrayContent = VETTORE_VISUALIZZATO : ContenutoArrayCorrente = VETTORE_VISUALIZZATO : m_MdgVettoreCorrente = VETTORE_VISUALIZZATO : mContenutoArray = VETTORE_VISUALIZZATO
         End If
 
         ' This relies on RUNNING being numerically above the setup levels. The toolbar and split
