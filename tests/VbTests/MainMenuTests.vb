@@ -225,17 +225,9 @@ Public Class MainMenuTests
     ''' its notices reach the main menu's message window here. The tools look for the main menu by
     ''' its program: one named ECTMainMenu.exe (the C# shell, waiting for its input) runs meanwhile.
     ''' </summary>
-    Private Shared messaging As ECTMainMenu.ClsWindowMessaging
     Private Sub LaunchAndClose(ByVal launch As Action, ByVal running As Func(Of Boolean))
-        Dim menu As String = Path.Combine(start.DataDir, "ECTMainMenu.exe")
-        File.Copy("/usr/lib/mono/4.5/csharp.exe", menu, True)
-        Dim mainMenu As Process = Process.Start(New ProcessStartInfo("mono", menu) With {.UseShellExecute = False, .RedirectStandardInput = True})
+        Dim mainMenu As Process = StartMainMenu(start.DataDir)
         Process.Start("ln", "-s """ & Path.GetFullPath(Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "Bin")) & """ """ & Path.Combine(start.DataDir, "Bin") & """").WaitForExit()
-        ' One message window for the tests: Mono keeps a released one, which the tools would find first.
-        If messaging Is Nothing Then
-            CommonModuleAC.Register_WM_ECTDN_x()
-            messaging = New ECTMainMenu.ClsWindowMessaging
-        End If
         MainMenuStartup.IsToolExited = False
         Dim exited As Boolean
         Try
@@ -249,6 +241,18 @@ Public Class MainMenuTests
         End Try
         Assert.True(exited)
     End Sub
+
+    Friend Shared messaging As ECTMainMenu.ClsWindowMessaging
+    ''' <summary>The program named ECTMainMenu.exe started from the folder; one message window for the tests: Mono keeps a released one, which the tools would find first.</summary>
+    Friend Shared Function StartMainMenu(ByVal folder As String) As Process
+        Dim menu As String = Path.Combine(folder, "ECTMainMenu.exe")
+        File.Copy("/usr/lib/mono/4.5/csharp.exe", menu, True)
+        If messaging Is Nothing Then
+            CommonModuleAC.Register_WM_ECTDN_x()
+            messaging = New ECTMainMenu.ClsWindowMessaging
+        End If
+        Return Process.Start(New ProcessStartInfo("mono", menu) With {.UseShellExecute = False, .RedirectStandardInput = True})
+    End Function
 
     ''' <summary>Runs this process's window loop until the condition holds, a minute at most.</summary>
     Private Shared Function Pumped(ByVal condition As Func(Of Boolean)) As Boolean

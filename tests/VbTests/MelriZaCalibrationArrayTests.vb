@@ -4,7 +4,8 @@ Imports App.DeviceStatus
 Imports W7kHE9rWcbWLx9JQ3mTM
 
 ' 027 MelriZa, the display program: a page's calibration-array control on a map shows the map
-' read from the ECU (the ECU stand-in's memory image) in its grid and its 3D chart.
+' read from the ECU (the ECU stand-in's memory image) in its grid and its 3D chart; a cell changed
+' in the grid is written to the ECU and reported to the main menu.
 Public Class MelriZaCalibrationArrayTests
     Implements IDisposable, IClassFixture(Of MelriZaMainWindow)
 
@@ -65,7 +66,7 @@ Public Class MelriZaCalibrationArrayTests
         Assert.True(state.setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, "ENGINE", AppContext.AppContext.DeviceCatalog))
         TalvaLor.DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, expert, True, True, state.update_controllo_da_vettore_DbDeviceDiverso.Dataset, state.update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, "ENGINE", fm)
         state.CalibrationListType = 105
-        state.Base.DeviceCompleFileName_full = "ENGINE"
+        state.Base.DeviceCompleFileName_full = AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_CompleteFormFullPath_FromUnknown("ENGINE")
         state.Base.Descriptor = "MAIN"
         state.Base.Calibration1BasedIndex = 1
         state.Base.DescriptorCategory = 1
@@ -97,6 +98,8 @@ Public Class MelriZaCalibrationArrayTests
             editor.Ricaricami()
             If editor.Stability = CalneZa.ECTConst.ArrayStabilitylevels.RUNNING Then Exit For
         Next
+        ' The page's calibration entry, which its opening builds.
+        CalibrationTools.BuildCalibrationEntry(slot)
         Return editor
     End Function
 
@@ -127,11 +130,45 @@ Public Class MelriZaCalibrationArrayTests
         End Using
     End Function
 
-    <Fact>
-    Public Sub AValueTypedOnACellsDoubleClickIsWrittenToTheEcu()
-        Dim editor As MelriZa.Controllo_tipo_CalibrationArray = OpenMap()
+    ''' <summary>
+    ''' The change notice (1300, from the displays: 1303) that the change sends to the main menu (a
+    ''' program named ECTMainMenu.exe runs meanwhile), as the main menu's message window reads it.
+    ''' The user32 stand-in copies the block into its shared area (mapped at &amp;H30000000, its
+    ''' first word the offset of the next block, the first at 8) and posts nothing to a window of
+    ''' the sender's own process: the block is handed to the window here.
+    ''' </summary>
+    Private Shared Function NoticeOf(ByVal change As Action) As CalibrationEditing.CalibrationEditorModule.PendingWriteBatch
+        Dim mainMenu As Process = MainMenuTests.StartMainMenu(Environment.CurrentDirectory)
+        Dim block As Integer
+        Using area As New FileStream(Path.Combine(Path.GetTempPath(), "user32-copydata.bin"), FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+            block = Math.Max(8, New BinaryReader(area).ReadInt32())
+        End Using
+        CalibrationEditing.CalibrationEditorModule.PendingBatches.Clear()
+        Try
+            change()
+        Finally
+            mainMenu.Kill()
+        End Try
+        GetType(ECTMainMenu.ClsWindowMessaging).GetMethod("WndProc", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(MainMenuTests.messaging, {Message.Create(MainMenuTests.messaging.Handle, &H4A, New IntPtr(1303), New IntPtr(&H30000000 + block))})
+        Return Assert.Single(CalibrationEditing.CalibrationEditorModule.PendingBatches)
+    End Function
+
+    ''' <summary>A change of the first value (1, at &amp;H1007) behind the key (the rights set here), its notice to the main menu checked.</summary>
+    Private Shared Sub AssertChanged(ByVal editor As MelriZa.Controllo_tipo_CalibrationArray, ByVal change As Action, ByVal value As Byte)
         AccessControl.EditPermissions.CanEdit = True
         editor.Grid_New.CurrentCell = editor.Grid_New.Rows(0).Cells(0)
+        Dim notice As CalibrationEditing.CalibrationEditorModule.PendingWriteBatch = NoticeOf(change)
+        Assert.Equal(CStr(value), CStr(editor.Grid_New.Rows(0).Cells(0).Value))
+        Assert.Equal(value, EcuByte(&H1007))
+        Assert.Equal({"ENGINE", "MAIN", "4096"}, {New String(notice.EditData.FullDeviceNameWithMultiIDAndElf).Trim(), New String(notice.EditData.Descriptor).Trim(), CStr(notice.EditData.CalibrationStartAddress)})
+        Dim changed As CalneZa.EvneZa.ModifiedByteInfo = Assert.Single(notice.GetChanges())
+        Assert.Equal({7, 1, CInt(value)}, {changed.offset, changed.valueBefore, changed.valueAfter})
+    End Sub
+
+    <Fact>
+    Public Sub AValueTypedOnACellsDoubleClickIsWrittenToTheEcuAndReportedToTheMainMenu()
+        Dim editor As MelriZa.Controllo_tipo_CalibrationArray = OpenMap()
+        ' The input box answered with 9.
         Dim answer As New Timer With {.Interval = 100}
         AddHandler answer.Tick, Sub()
                                     For Each box As CalneZa.frmCustomInputBox In Application.OpenForms.OfType(Of CalneZa.frmCustomInputBox)().ToList()
@@ -141,19 +178,13 @@ Public Class MelriZaCalibrationArrayTests
                                     Next
                                 End Sub
         answer.Start()
-        GetType(DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(editor.Grid_New, {New DataGridViewCellEventArgs(0, 0)})
-        answer.Stop()
-        Assert.Equal("9", CStr(editor.Grid_New.Rows(0).Cells(0).Value))
-        Assert.Equal(9, EcuByte(&H1007))
+        AssertChanged(editor, Sub() GetType(DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(editor.Grid_New, {New DataGridViewCellEventArgs(0, 0)}), 9)
+        answer.Dispose()
     End Sub
 
     <Fact>
-    Public Sub StepUpOnACellIsWrittenToTheEcu()
+    Public Sub StepUpOnACellIsWrittenToTheEcuAndReportedToTheMainMenu()
         Dim editor As MelriZa.Controllo_tipo_CalibrationArray = OpenMap()
-        AccessControl.EditPermissions.CanEdit = True
-        editor.Grid_New.CurrentCell = editor.Grid_New.Rows(0).Cells(0)
-        GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(editor.ToolStripVettore, {New ToolStripItemClickedEventArgs(editor.ToolStripVettore.Items("BUTTON01"))})
-        Assert.Equal("2", CStr(editor.Grid_New.Rows(0).Cells(0).Value))
-        Assert.Equal(2, EcuByte(&H1007))
+        AssertChanged(editor, Sub() GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(editor.ToolStripVettore, {New ToolStripItemClickedEventArgs(editor.ToolStripVettore.Items("BUTTON01"))}), 2)
     End Sub
 End Class
