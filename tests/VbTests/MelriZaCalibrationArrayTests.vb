@@ -4,7 +4,8 @@ Imports App.DeviceStatus
 Imports W7kHE9rWcbWLx9JQ3mTM
 
 ' 027 MelriZa, the display program: a page's calibration-array control on a map shows the map
-' read from the ECU (the ECU stand-in's memory image) in its grid and its 3D chart.
+' read from the ECU (the ECU stand-in's memory image) in its grid and its 3D chart; a cell changed
+' in the grid is written to the ECU and reported to the main menu.
 Public Class MelriZaCalibrationArrayTests
     Implements IDisposable, IClassFixture(Of MelriZaMainWindow)
 
@@ -19,14 +20,15 @@ Public Class MelriZaCalibrationArrayTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        AccessControl.EditPermissions.CanEdit = False
         ApplicationRuntime.PollingModule.StopCommunication()
         AppContext.AppContext.LanguageData.Reset()
         MelriZaDisplayTests.ClosePages()
         Environment.CurrentDirectory = Path.GetDirectoryName(folder)
     End Sub
 
-    <Fact>
-    Public Sub MapShowsItsValuesInTheGridAndThe3dSurface()
+    ' The map M1 on a page, loaded as the program loads it, a step a call.
+    Private Function OpenMap() As MelriZa.Controllo_tipo_CalibrationArray
         ' The calibration editor's test device: a 2 x 3 map of bytes in the table at &H1000.
         Directory.CreateDirectory("Templates")
         File.Copy(Path.Combine(System.AppContext.BaseDirectory, "..", "..", "..", "011_DeviceAssignment", "data", "Templates", "template.XML"), Path.Combine("Templates", "template.XML"))
@@ -64,7 +66,7 @@ Public Class MelriZaCalibrationArrayTests
         Assert.True(state.setCurrentDtb(AppContext.AppContext.MainForm, AppContext.AppContext.RemoteDeviceManager, "ENGINE", AppContext.AppContext.DeviceCatalog))
         TalvaLor.DeviceProperties.Get_MainDevice_Properties_ByDeviceName(AppContext.AppContext.DeviceCatalog, AppContext.AppContext.Devices(0).ECTCommObj, ClientHelpers.ClientUtilityModule.DeviceKeyList, MelriZaCommonModule.IsGridVisible, expert, True, True, state.update_controllo_da_vettore_DbDeviceDiverso.Dataset, state.update_controllo_da_vettore_DbDeviceDiverso.DeviceIsEncrypted, "ENGINE", fm)
         state.CalibrationListType = 105
-        state.Base.DeviceCompleFileName_full = "ENGINE"
+        state.Base.DeviceCompleFileName_full = AppContext.AppContext.DeviceCatalog.GetDevice_MainDevice_CompleteFormFullPath_FromUnknown("ENGINE")
         state.Base.Descriptor = "MAIN"
         state.Base.Calibration1BasedIndex = 1
         state.Base.DescriptorCategory = 1
@@ -92,11 +94,18 @@ Public Class MelriZaCalibrationArrayTests
         Dim editor As MelriZa.Controllo_tipo_CalibrationArray = page.GetCalibrationArray(map.MyKeyInCollection, found)
         Assert.True(found)
 
-        ' Loaded as the program loads it, a step a call, then shown in 3D.
         For tick As Integer = 1 To 5
             editor.Ricaricami()
             If editor.Stability = CalneZa.ECTConst.ArrayStabilitylevels.RUNNING Then Exit For
         Next
+        ' The page's calibration entry, which its opening builds.
+        CalibrationTools.BuildCalibrationEntry(slot)
+        Return editor
+    End Function
+
+    <Fact>
+    Public Sub MapShowsItsValuesInTheGridAndThe3dSurface()
+        Dim editor As MelriZa.Controllo_tipo_CalibrationArray = OpenMap()
         ' The grid: the first break points over the columns, the second ones on the rows.
         Assert.Equal({"10", "20", "30"}, editor.Grid_New.Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.HeaderText).ToArray())
         Assert.Equal({"1", "2", "3", "4", "5", "6"}, editor.Grid_New.Rows.Cast(Of DataGridViewRow).SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell).Select(Function(c) CStr(c.Value))).ToArray())
@@ -111,5 +120,71 @@ Public Class MelriZaCalibrationArrayTests
         Assert.Equal({3, 2}, {surface.Data.GridSizeX, surface.Data.GridSizeZ})
         Assert.Equal({1.0, 6.0}, {surface.Data.GetDoubleValue(0, 0), surface.Data.GetDoubleValue(2, 1)})
         Assert.True(editor.Chart3d.Height > 1)
+    End Sub
+
+    ''' <summary>The byte at the address in the ECU stand-in's memory.</summary>
+    Private Shared Function EcuByte(ByVal address As Integer) As Byte
+        Using image As New FileStream(Path.Combine(Path.GetTempPath(), "EcbClientDLL-ecu.img"), FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+            image.Seek(address, SeekOrigin.Begin)
+            Return CByte(image.ReadByte())
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' The change notice (1300, from the displays: 1303) that the change sends to the main menu (a
+    ''' program named ECTMainMenu.exe runs meanwhile), as the main menu's message window reads it.
+    ''' The user32 stand-in copies the block into its shared area (mapped at &amp;H30000000, its
+    ''' first word the offset of the next block, the first at 8) and posts nothing to a window of
+    ''' the sender's own process: the block is handed to the window here.
+    ''' </summary>
+    Private Shared Function NoticeOf(ByVal change As Action) As CalibrationEditing.CalibrationEditorModule.PendingWriteBatch
+        Dim mainMenu As Process = MainMenuTests.StartMainMenu(Environment.CurrentDirectory)
+        Dim block As Integer
+        Using area As New FileStream(Path.Combine(Path.GetTempPath(), "user32-copydata.bin"), FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+            block = Math.Max(8, New BinaryReader(area).ReadInt32())
+        End Using
+        CalibrationEditing.CalibrationEditorModule.PendingBatches.Clear()
+        Try
+            change()
+        Finally
+            mainMenu.Kill()
+        End Try
+        GetType(ECTMainMenu.ClsWindowMessaging).GetMethod("WndProc", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(MainMenuTests.messaging, {Message.Create(MainMenuTests.messaging.Handle, &H4A, New IntPtr(1303), New IntPtr(&H30000000 + block))})
+        Return Assert.Single(CalibrationEditing.CalibrationEditorModule.PendingBatches)
+    End Function
+
+    ''' <summary>A change of the first value (1, at &amp;H1007) behind the key (the rights set here), its notice to the main menu checked.</summary>
+    Private Shared Sub AssertChanged(ByVal editor As MelriZa.Controllo_tipo_CalibrationArray, ByVal change As Action, ByVal value As Byte)
+        AccessControl.EditPermissions.CanEdit = True
+        editor.Grid_New.CurrentCell = editor.Grid_New.Rows(0).Cells(0)
+        Dim notice As CalibrationEditing.CalibrationEditorModule.PendingWriteBatch = NoticeOf(change)
+        Assert.Equal(CStr(value), CStr(editor.Grid_New.Rows(0).Cells(0).Value))
+        Assert.Equal(value, EcuByte(&H1007))
+        Assert.Equal({"ENGINE", "MAIN", "4096"}, {New String(notice.EditData.FullDeviceNameWithMultiIDAndElf).Trim(), New String(notice.EditData.Descriptor).Trim(), CStr(notice.EditData.CalibrationStartAddress)})
+        Dim changed As CalneZa.EvneZa.ModifiedByteInfo = Assert.Single(notice.GetChanges())
+        Assert.Equal({7, 1, CInt(value)}, {changed.offset, changed.valueBefore, changed.valueAfter})
+    End Sub
+
+    <Fact>
+    Public Sub AValueTypedOnACellsDoubleClickIsWrittenToTheEcuAndReportedToTheMainMenu()
+        Dim editor As MelriZa.Controllo_tipo_CalibrationArray = OpenMap()
+        ' The input box answered with 9.
+        Dim answer As New Timer With {.Interval = 100}
+        AddHandler answer.Tick, Sub()
+                                    For Each box As CalneZa.frmCustomInputBox In Application.OpenForms.OfType(Of CalneZa.frmCustomInputBox)().ToList()
+                                        answer.Stop()
+                                        box.Controls.Find("Testo", True)(0).Text = "9"
+                                        CType(box.Controls.Find("_comandi_0", True)(0), Button).PerformClick()
+                                    Next
+                                End Sub
+        answer.Start()
+        AssertChanged(editor, Sub() GetType(DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(editor.Grid_New, {New DataGridViewCellEventArgs(0, 0)}), 9)
+        answer.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub StepUpOnACellIsWrittenToTheEcuAndReportedToTheMainMenu()
+        Dim editor As MelriZa.Controllo_tipo_CalibrationArray = OpenMap()
+        AssertChanged(editor, Sub() GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(editor.ToolStripVettore, {New ToolStripItemClickedEventArgs(editor.ToolStripVettore.Items("BUTTON01"))}), 2)
     End Sub
 End Class
