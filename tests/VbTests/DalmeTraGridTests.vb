@@ -11,7 +11,7 @@ Public Class DalmeTraGridTests
     End Sub
 
     ''' <summary>The map M1 selected in a window's tree, so that its grid shows it.</summary>
-    Private Shared Sub SelectMap(ByVal index As Integer)
+    Friend Shared Sub SelectMap(ByVal index As Integer)
         Dim objectIndex As Integer = Array.FindIndex(AppState.CalibrationGlobals.Calibrations(index).OGGETTI_ARRAY, Function(o) o IsNot Nothing AndAlso o.FactoryName = "M1")
         Dim tree As DevComponents.AdvTree.AdvTree = AppState.CalibrationGlobals.CalibrationMenus(index).ElencoGruppiEOggettiTreeDEV
         tree.SelectedNode = Nodes(tree.Nodes).First(Function(n) TypeOf n.DataKey Is DescriptorReader.DescriptorLookup.GridRowKey AndAlso CType(n.DataKey, DescriptorReader.DescriptorLookup.GridRowKey).ObjectIndex = objectIndex)

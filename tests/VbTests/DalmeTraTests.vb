@@ -31,6 +31,7 @@ Public Class DalmeTraStart
         EvneZa.CaricaFileMenu("DalmeTra", CalibrationEditor.ApplicationModule.SettingsDataSet)
         EvneZa.CaricaFileMenu("MelsaVik", CalibrationEditor.ApplicationModule.CalibrationDataSet)
         CalibrationEditor.ApplicationModule.SharedData = New EvmeLor
+        CalibrationEditor.ApplicationModule.DeviceScanner = New TalvaLor.ECTScanForDevice
         CalibrationEditor.ApplicationModule.CalibrationEditor = New TalvaLor.CalibrationModifier(Nothing, AppWindowState.CalibrationProgressMonitor.EditorWindowName, 1)
         AppState.CalibrationGlobals.LanguageCode = "L" & AppState.CalibrationGlobals.LanguageId
         ' The profile shipped in the data folder (the registry's may name another test's).
@@ -175,6 +176,110 @@ Public Class DalmeTraTests
             End Using
         Finally
             File.Delete(Path.Combine("USER", "DEFAULT.USR", "Workspace", "CalibrationEditorRecentWorkspaces"))
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The notices the editor sent (to the main menu's message window, found as the main menu runs)
+    ''' while action ran, handed to the main menu's receiver as its window gets them: WM_COPYDATA,
+    ''' wParam the notice, lParam the block the user32 stand-in copied into its shared area (its
+    ''' next free offset first, the blocks from 8 on, each its COPYDATASTRUCT and data), then the
+    ''' main menu's timer.
+    ''' </summary>
+    Private Shared Sub Notified(ByVal receiver As ECTMainMenu.ClsWindowMessaging, ByVal notice As Integer, ByVal action As Action)
+        Dim area As String = Path.Combine(Path.GetTempPath(), "user32-copydata.bin")
+        Dim at As Integer = If(File.Exists(area), BitConverter.ToInt32(File.ReadAllBytes(area), 0), 0)
+        If at < 8 Then at = 8
+        Assert.Equal({}, DalmeTraDevice.Answered(action))
+        Dim block As New IntPtr(&H30000000L + at)
+        Dim copied As CalneZa.MessageModule.COPYDATASTRUCT = CType(Runtime.InteropServices.Marshal.PtrToStructure(block, GetType(CalneZa.MessageModule.COPYDATASTRUCT)), CalneZa.MessageModule.COPYDATASTRUCT)
+        Assert.True(copied.cbData > 0)
+        GetType(ECTMainMenu.ClsWindowMessaging).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(receiver, {Message.Create(receiver.Handle, &H4A, New IntPtr(notice + 2), block)})
+        GetType(MainMenuForm).GetMethod("MonitorTimer_Tick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(New MainMenuForm, {Nothing, EventArgs.Empty})
+    End Sub
+
+    ''' <summary>
+    ''' Behind the key (the main page's right set in the key the line read): the Opener's ECU page of a
+    ''' device whose table stands in the ECU stand-in shows the ECU's values, a cell stepped up and
+    ''' applied is written into the ECU, and the editor's notices give the main menu one session of
+    ''' the table with that change as its undo step, which closing the window ends.
+    ''' </summary>
+    <Fact>
+    Public Sub AnEcuPageChangedBehindTheKeyReachesTheEcuAndTheMainMenusSession()
+        DalmeTraDevice.UseCalibrationDevice()
+        ' The ECU: its static table (its start at address 0) and the table's 16 bytes at 0x1000.
+        ZenteVexTests.EcuMemory(0, 4, {0, 0, &H40, 0})
+        ZenteVexTests.EcuMemory(&H1000, 16, Enumerable.Range(21, 16).Select(Function(b) CByte(b)).ToArray())
+        ' The main menu: running (a program of its name), its message window, texts, line and device list.
+        File.Copy("/usr/lib/mono/4.5/csharp.exe", "ECTMainMenu.exe", True)
+        Dim mainMenu As Process = Process.Start(New ProcessStartInfo("mono", "ECTMainMenu.exe") With {.UseShellExecute = False, .RedirectStandardInput = True})
+        Dim receiver As New ECTMainMenu.ClsWindowMessaging
+        Resources2.LanguageHelper.MainMenuData = New DataSet
+        Resources2.LanguageHelper.CommonMenuData = New DataSet
+        EvneZa.CaricaFileMenu("ECTMainMenu", Resources2.LanguageHelper.MainMenuData)
+        EvneZa.CaricaFileMenu("MelsaVik", Resources2.LanguageHelper.CommonMenuData)
+        EctAppLauncher.ToolLauncher.LoadLanguageSetting()
+        EctMain.MainMenuStartup.GeneralSettings = New ECTGPSettings(Environment.SpecialFolder.ApplicationData, "ECTMainMenuTests")
+        EctMain.MainMenuStartup.ServerNodes = TalvaLor.EvneZa.GetIps(False)
+        EctMain.MainMenuStartup.ExtraFilePaths = New List(Of String) From {"CAN", "K-LINE", "ETHERNET"}
+        EctMain.MainMenuStartup.SharedData = CalibrationEditor.ApplicationModule.SharedData
+        EctMain.MainMenuStartup.CalibrationEditor = New TalvaLor.CalibrationModifier(Nothing, "ELVENO_ECTDN_MAINMENU_MSG_MANAGER", 2)
+        ' A window as the main window opens one for a new main calibration, its line to the ECU stand-in open.
+        Dim window As New DalmeTra.CalibC(2, Nothing)
+        Call New Form().Controls.Add(window)
+        AppState.CalibrationGlobals.CalibrationMenus(2) = window
+        window.ConfiguraBarra()
+        With AppState.CalibrationGlobals.Calibrations(2)
+            .FormLoaded = True
+            .Requested_Calibration_Type_assignment = 1
+            .default_Calibration_Type = 1
+            .finestra_confronto = -1
+            .BasicCalibrationInfo.TabelType = 1
+            Assert.True(.ECTCommObj.SCO_InitComunicazione("tests"))
+            .ComunicazioneInizializzata = True
+            ' Behind the key: the main page's right set in the key the line read.
+            Dim key(31) As Byte
+            Assert.True(.ECTCommObj.SCO_LeggiAutorizzazioni(key, False))
+            key(0) = 1
+        End With
+        AppState2.CalibrationEditorModule.IsOnline = True
+        Try
+            Using opener As New DalmeTra.Opener(2)
+                CType(GetType(DalmeTra.Opener).GetField("fromEcu", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(opener), RadioButton).Checked = True
+                opener.Show()
+                Notified(receiver, 1000, Sub() CType(GetType(DalmeTra.Opener).GetProperty("okButton", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(opener), Button).PerformClick())
+            End Using
+            ' The map's values as the ECU holds them (row 0 and column 0 its breakpoints).
+            DalmeTraGridTests.SelectMap(2)
+            Dim grid As DataGridView = DalmeTraStart.Part(Of DataGridView)(window, "Grid_New")
+            Assert.Equal({"28", "29", "30"}, grid.Rows(1).Cells.Cast(Of DataGridViewCell).Skip(1).Select(Function(c) CStr(c.Value)))
+            Dim session As CalibrationEditing.CalibrationEditorModule.CalibrationSession = CalibrationEditing.CalibrationEditorModule.Sessions.Single()
+            Assert.Equal("ENGINE", New String(session.EditData.FullDeviceName).Trim())
+            Assert.Equal("MAIN", New String(session.EditData.Descriptor).Trim())
+            Assert.Equal(&H1000UL, session.EditData.CalibrationStartAddress)
+            Assert.Equal(AppState.CalibrationGlobals.Calibrations(2).BasicCalibrationInfo.num_bytes_tabella, session.EditData.CalibrationSize)
+
+            ' The editor's line again: the main menu's own, opened and closed in this one process, closed the ECU stand-in's.
+            Assert.True(AppState.CalibrationGlobals.Calibrations(2).ECTCommObj.SCO_InitComunicazione("tests"))
+            ' The first value stepped up (the + key) and applied: into the ECU, and the main menu's undo step.
+            grid.CurrentCell = grid.Rows(1).Cells(1)
+            Assert.Equal({}, DalmeTraDevice.Answered(Sub() GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New KeyEventArgs(Keys.Add)})))
+            Notified(receiver, 1300, Sub() GetType(ToolStrip).GetMethod("OnItemClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(window.ToolStripVettore, {New ToolStripItemClickedEventArgs(window.ToolStripVettore.Items("BUTTON08"))}))
+            Assert.Equal(CByte(29), ZenteVexTests.EcuMemory(&H1007, 1)(0))
+            Dim change As EvneZa.ModifiedByteInfo = session.UndoSteps.Single().GetChanges().Single()
+            Assert.Equal({7, 28, 29}, {change.offset, change.valueBefore, change.valueAfter})
+            Assert.True(session.Modified)
+
+            ' Closing the window releases the table: the session ends.
+            Notified(receiver, 1100, Sub() window.Closemenu2.PerformClick())
+            Assert.Empty(CalibrationEditing.CalibrationEditorModule.Sessions)
+        Finally
+            AppState2.CalibrationEditorModule.IsOnline = False
+            AppState.CalibrationGlobals.Calibrations(2).FormLoaded = False
+            AppState.CalibrationGlobals.Calibrations(2).ECTCommObj.SCO_ChiudiServerComunicazione()
+            CalibrationEditing.CalibrationEditorModule.Sessions.Clear()
+            receiver.Dispose()
+            mainMenu.Kill()
         End Try
     End Sub
 End Class

@@ -256,7 +256,7 @@ Public Class ZenteVexTests
     End Function
 
     ' The ECU stand-in's memory (its image file in the temp folder): count bytes read at address, or bytes written there.
-    Private Shared Function EcuMemory(ByVal address As Long, ByVal count As Integer, Optional ByVal bytes() As Byte = Nothing) As Byte()
+    Friend Shared Function EcuMemory(ByVal address As Long, ByVal count As Integer, Optional ByVal bytes() As Byte = Nothing) As Byte()
         Using image As New FileStream(Path.Combine(Path.GetTempPath(), "EcbClientDLL-ecu.img"), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
             image.Seek(address, SeekOrigin.Begin)
             If bytes IsNot Nothing Then image.Write(bytes, 0, bytes.Length) : Return bytes

@@ -89,23 +89,37 @@ Module CalibrationProgressMonitor
 
     ''' <summary>
     ''' Tells the displays and the main menu that calibration calIndex changed (commandBase + the
-    ''' editor's client ID as wParam of a WM_COPYDATA holding the calibration record); the changed
-    ''' area is address and length. Best effort: a tool that isn't running gets nothing.
+    ''' editor's client ID as wParam of a WM_COPYDATA holding the calibration record: its device,
+    ''' type, descriptor, table start and size); the changed area is address and length, and a
+    ''' change (1300) is followed by the bytes of its step (StepChangedBufferInfo, each its offset
+    ''' in the table, value before and after), which it hands on. Best effort: a tool that isn't
+    ''' running gets nothing.
     ''' </summary>
     Public Sub SendCommand(ByVal calIndex As Integer, ByVal modified As Boolean, ByVal commandBase As Integer, ByVal address As ULong, ByVal length As Integer)
         Dim record As New EvneZa.PassaggioDatiEditazioneCalibrazione
+        Dim changes As New List(Of Byte)
         With AppState.CalibrationGlobals.Calibrations(calIndex)
             record.FullDeviceNameWithMultiIDAndElf = IO.Path.GetFileNameWithoutExtension(StringModule.StringaNonNull(.Device_della_calibrazione_fullPathDeviceName)).ToCharArray
             record.CalibrationType = .Requested_Calibration_Type
-            record.Descriptor = "".ToCharArray
+            record.Descriptor = StringModule.StringaNonNull(.nome_descrittore).ToCharArray
             record.CalibrationIndex1based = .tabella_selezionata
+            If .BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata IsNot Nothing Then record.CalibrationStartAddress = .BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue
+            record.CalibrationSize = .BasicCalibrationInfo.num_bytes_tabella
             record.ChangedMemoryAreaStartAddress = address
             record.ChangedMemoryAreaSize = length
             record.ECTModifierClientID = EditorClientID
             record.ECTObjectGUID = StringModule.StringaNonNull(.CalibrationEditingGUID).ToCharArray
             record.DD_PageSize = 1
+            If commandBase = 1300 Then
+                For Each change As EvneZa.ModifiedByteInfo In .StepChangedBufferInfo
+                    changes.AddRange(BitConverter.GetBytes(change.offset))
+                    changes.Add(change.valueBefore)
+                    changes.Add(change.valueAfter)
+                Next
+                Array.Resize(.StepChangedBufferInfo, 0)
+            End If
         End With
-        Dim bytes As Byte() = record.ToByteArray
+        Dim bytes As Byte() = record.ToByteArray.Concat(changes).ToArray
         For Each windowName As String In {"ELVENO_ECTDN_DISPLAY_MSG_MANAGER", "ELVENO_ECTDN_MAINMENU_MSG_MANAGER"}
             Try
                 Dim hwnd As IntPtr = ProcessAndWindowModule.GetWindowHandleFromWindowName(vbNullString, windowName)

@@ -95,10 +95,14 @@ Module DescriptorLookup
         Return False
     End Function
 
-    ''' <summary>The name field of the calibration's descriptor (category 1), at its table's address.</summary>
+    ''' <summary>
+    ''' The name field of the calibration's descriptor (category 1), at its table's address. None
+    ''' found is no error (notFound, which stops the callers' load, stays False): the table is then
+    ''' named by its number.
+    ''' </summary>
     Public Function FindDescriptor(ByVal dataset As DataSet, ByVal category As Integer, ByVal calIndex As Integer, ByRef address As AddressS, ByRef descriptor As OggettoDescrittoreClass, ByRef notFound As Boolean) As Boolean
-        notFound = Not FindObjectOfType(calIndex, TalvaLor.TypeNumber.AsciiTemp, descriptor)
-        Return Not notFound
+        notFound = False
+        Return FindObjectOfType(calIndex, TalvaLor.TypeNumber.AsciiTemp, descriptor)
     End Function
     Public Function TryReadDescriptor(ByVal dataset As DataSet, ByVal category As Integer, ByVal calIndex As Integer, ByRef address As AddressS, ByRef descriptor As OggettoDescrittoreClass, ByRef notFound As Boolean) As Boolean
         Return FindDescriptor(dataset, category, calIndex, address, descriptor, notFound)

@@ -79,16 +79,19 @@ Partial Module CalibrationGridHelper
 
     ''' <summary>
     ''' count bytes of data into the table at offset, the table marked changed; on line they are sent
-    ''' to the ECU too when sendNow.
+    ''' to the ECU too when sendNow, each byte with its value before and after in the step of the
+    ''' change notice.
     ''' </summary>
     Private Function WriteTableBytes(ByVal calIndex As Integer, ByVal offset As ULong, ByVal data As Byte(), ByVal count As Integer, ByVal sendNow As Boolean) As Boolean
         With Calibrations(calIndex)
             If CLng(offset) + count - 1 > UBound(.Tabella_array_0based) Then Return False
+            Dim online As Boolean = sendNow AndAlso AppState2.CalibrationEditorModule.IsOnline AndAlso .BasicCalibrationInfo.TabelType = 1
             For i As Integer = 0 To count - 1
+                If online Then .StepChangedBufferInfo = .StepChangedBufferInfo.Concat({New EvneZa.ModifiedByteInfo With {.offset = CInt(offset) + i, .valueBefore = Calibrations(calIndex).Tabella_array_0based(CInt(offset) + i), .valueAfter = data(i)}}).ToArray()
                 .Tabella_array_0based(CInt(offset) + i) = data(i)
             Next
             IsTableModified(calIndex) = True
-            If sendNow AndAlso AppState2.CalibrationEditorModule.IsOnline AndAlso .BasicCalibrationInfo.TabelType = 1 Then
+            If online Then
                 .ECTCommObj.WriteCAN_XBasedBuffer(.BasicCalibrationInfo.Devicename, TableStart(calIndex) + offset, data, 0, count)
                 AppWindowState.CalibrationProgressMonitor.SendCommand(calIndex, True, 1300, TableStart(calIndex) + offset, count)
             End If
