@@ -187,13 +187,20 @@ Public Class DalmeTraTests
     ''' main menu's timer.
     ''' </summary>
     Private Shared Sub Notified(ByVal receiver As ECTMainMenu.ClsWindowMessaging, ByVal notice As Integer, ByVal action As Action)
-        Dim area As String = Path.Combine(Path.GetTempPath(), "user32-copydata.bin")
-        Dim at As Integer = If(File.Exists(area), BitConverter.ToInt32(File.ReadAllBytes(area), 0), 0)
-        If at < 8 Then at = 8
+        Dim nextFree As Func(Of Integer) = Function()
+                                               Using area As New FileStream(Path.Combine(Path.GetTempPath(), "user32-copydata.bin"), FileMode.OpenOrCreate, FileAccess.Read, FileShare.ReadWrite)
+                                                   Dim word(3) As Byte
+                                                   area.Read(word, 0, 4)
+                                                   Return Math.Max(8, BitConverter.ToInt32(word, 0))
+                                               End Using
+                                           End Function
+        Dim at As Integer = nextFree()
         Assert.Equal({}, DalmeTraDevice.Answered(action))
+        ' A notice was sent (the area starts again at 8 once full).
+        Dim after As Integer = nextFree()
+        Assert.NotEqual(at, after)
+        If after < at Then at = 8
         Dim block As New IntPtr(&H30000000L + at)
-        Dim copied As CalneZa.MessageModule.COPYDATASTRUCT = CType(Runtime.InteropServices.Marshal.PtrToStructure(block, GetType(CalneZa.MessageModule.COPYDATASTRUCT)), CalneZa.MessageModule.COPYDATASTRUCT)
-        Assert.True(copied.cbData > 0)
         GetType(ECTMainMenu.ClsWindowMessaging).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(receiver, {Message.Create(receiver.Handle, &H4A, New IntPtr(notice + 2), block)})
         GetType(MainMenuForm).GetMethod("MonitorTimer_Tick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(New MainMenuForm, {Nothing, EventArgs.Empty})
     End Sub
@@ -229,6 +236,7 @@ Public Class DalmeTraTests
         Call New Form().Controls.Add(window)
         AppState.CalibrationGlobals.CalibrationMenus(2) = window
         window.ConfiguraBarra()
+        Dim key(31) As Byte
         With AppState.CalibrationGlobals.Calibrations(2)
             .FormLoaded = True
             .Requested_Calibration_Type_assignment = 1
@@ -238,7 +246,6 @@ Public Class DalmeTraTests
             Assert.True(.ECTCommObj.SCO_InitComunicazione("tests"))
             .ComunicazioneInizializzata = True
             ' Behind the key: the main page's right set in the key the line read.
-            Dim key(31) As Byte
             Assert.True(.ECTCommObj.SCO_LeggiAutorizzazioni(key, False))
             key(0) = 1
         End With
@@ -274,6 +281,7 @@ Public Class DalmeTraTests
             Notified(receiver, 1100, Sub() window.Closemenu2.PerformClick())
             Assert.Empty(CalibrationEditing.CalibrationEditorModule.Sessions)
         Finally
+            key(0) = 0
             AppState2.CalibrationEditorModule.IsOnline = False
             AppState.CalibrationGlobals.Calibrations(2).FormLoaded = False
             AppState.CalibrationGlobals.Calibrations(2).ECTCommObj.SCO_ChiudiServerComunicazione()
