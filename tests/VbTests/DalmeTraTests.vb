@@ -214,8 +214,9 @@ Public Class DalmeTraTests
     <Fact>
     Public Sub AnEcuPageChangedBehindTheKeyReachesTheEcuAndTheMainMenusSession()
         DalmeTraDevice.UseCalibrationDevice()
-        ' The ECU: its static table (its start at address 0) and the table's 16 bytes at 0x1000.
+        ' The ECU: its static table (its start at address 0) without the calibration's password word (entry 133), and the table's 16 bytes at 0x1000.
         ZenteVexTests.EcuMemory(0, 4, {0, 0, &H40, 0})
+        ZenteVexTests.EcuMemory(&H4000 + 133 * 6, 6, {0, 0, 0, 0, 0, 0})
         ZenteVexTests.EcuMemory(&H1000, 16, Enumerable.Range(21, 16).Select(Function(b) CByte(b)).ToArray())
         ' The main menu: running (a program of its name), its message window, texts, line and device list.
         File.Copy("/usr/lib/mono/4.5/csharp.exe", "ECTMainMenu.exe", True)
