@@ -222,6 +222,7 @@ Public Class DalmeTraTests
         File.Copy("/usr/lib/mono/4.5/csharp.exe", "ECTMainMenu.exe", True)
         Dim mainMenu As Process = Process.Start(New ProcessStartInfo("mono", "ECTMainMenu.exe") With {.UseShellExecute = False, .RedirectStandardInput = True})
         Dim receiver As New ECTMainMenu.ClsWindowMessaging
+        CalibrationEditing.CalibrationEditorModule.Sessions.Clear()
         Resources2.LanguageHelper.MainMenuData = New DataSet
         Resources2.LanguageHelper.CommonMenuData = New DataSet
         EvneZa.CaricaFileMenu("ECTMainMenu", Resources2.LanguageHelper.MainMenuData)
