@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Codes of the display program's controls (CtrlWinClass.tipo, as its builder and polling read
 ''' them: 1 text that can act as a command, 2 measure, 3 chart, 4 LED, 5 gauge, 6 potentiometer,
-''' 11 numeric text) and of the potentiometer's slider kinds (CtrlWinClass.PotSliderID, 1 to 7,
+''' 13 memory dump) and of the potentiometer's slider kinds (CtrlWinClass.PotSliderID, 1 to 7,
 ''' 7 being the default the loader puts for 0).
 ''' </summary>
 Public NotInheritable Class MiscEnum
@@ -13,7 +13,7 @@ Public NotInheritable Class MiscEnum
         Gauge = 5
         Potenziometro = 6
         PushButton = 7
-        CtrlTestoAggiornabileApparizioneDaDatoVar = 11
+        CtrlTestoAggiornabileApparizioneDaDatoVar = 13
     End Enum
 
     Public Enum PotSliderEnum As Short

@@ -15,6 +15,11 @@ Public Class MelriZaEditorObjectsTests
         Directory.CreateDirectory(folder)
         Environment.CurrentDirectory = folder
         AppContext.AppContext.ExportDataWindowEnabled = True
+        WriteEngineDevice()
+    End Sub
+
+    ' The shipped texts and the test device, in the current folder.
+    Friend Shared Sub WriteEngineDevice()
         MelriZaCommonModule.OperatorName = "L1"
         ' The shipped texts (the data folder's lang\MelriZa.SDBX), read as the start reads them.
         Directory.CreateDirectory("lang")
@@ -49,7 +54,7 @@ Public Class MelriZaEditorObjectsTests
     End Sub
 
     ' The popup's command on a page, the picker answered as the user answers it once it shows.
-    Private Shared Sub AddThroughPicker(ByVal page As VEAXKUri1SumupvQThgK.DisplayController, ByVal command As String, ByVal answer As Action(Of MelriZa.frmDeviceChannel))
+    Friend Shared Sub AddThroughPicker(ByVal page As VEAXKUri1SumupvQThgK.DisplayController, ByVal command As String, ByVal answer As Action(Of MelriZa.frmDeviceChannel))
         Dim timer As New System.Windows.Forms.Timer With {.Interval = 100}
         AddHandler timer.Tick, Sub()
                                    Dim picker As MelriZa.frmDeviceChannel = Application.OpenForms.OfType(Of MelriZa.frmDeviceChannel)().FirstOrDefault()
@@ -65,7 +70,7 @@ Public Class MelriZaEditorObjectsTests
     End Sub
 
     ' The channel of that name ticked, then Select.
-    Private Shared Sub TickChannel(ByVal picker As MelriZa.frmDeviceChannel, ByVal name As String)
+    Friend Shared Sub TickChannel(ByVal picker As MelriZa.frmDeviceChannel, ByVal name As String)
         For Each row As DataGridViewRow In picker.ListaCanali.Rows
             If CStr(row.Cells("FactoryName").Value) = name Then row.Cells("Chk").Value = True
         Next
@@ -102,7 +107,7 @@ Public Class MelriZaEditorObjectsTests
     End Function
 
     ' The program's own poll ticks (the main window's timer, 20 ms apart), until the condition holds.
-    Private Shared Sub Poll(ByVal until As Func(Of Boolean))
+    Friend Shared Sub Poll(ByVal until As Func(Of Boolean))
         For tick As Integer = 1 To 20
             Threading.Thread.Sleep(20)
             MainWindow.MainWindowModule.RunUpdateCycle()
@@ -316,7 +321,7 @@ Public Class MelriZaEditorObjectsTests
 
     ' The popup's Properties on that object, in edit mode, which the interface permission key
     ' grants (refused by the stand-in).
-    Private Shared Function OpenProperties(ByVal item As TalvaLor.CtrlWinClass) As MelriZa.frmProperties
+    Friend Shared Function OpenProperties(ByVal item As TalvaLor.CtrlWinClass) As MelriZa.frmProperties
         item.Selected = True
         MelriZaCommonModule.FormStates(item.windowindex).Modifica_Abilitata = True
         MelriZaCommonModule.ItemControllers(item.windowindex).HandlePopupCommand("WINEDITOR_POPUP_PROPERTIES")
@@ -327,7 +332,7 @@ Public Class MelriZaEditorObjectsTests
 
     ' The page saved, closed and opened again, as the program started again (with what comes
     ' first): its objects.
-    Private Shared Function SavedAndOpenedAgain(ByVal slot As Integer, Optional ByVal beforeOpening As Action = Nothing) As List(Of TalvaLor.CtrlWinClass)
+    Friend Shared Function SavedAndOpenedAgain(ByVal slot As Integer, Optional ByVal beforeOpening As Action = Nothing) As List(Of TalvaLor.CtrlWinClass)
         Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
         page.HandlePopupCommand("WINEDITOR_POPUP_SAVE")
         Dim saved As String = MelriZaCommonModule.FormStates(slot).Databasepath & "\PAGE.WDBX"
@@ -341,7 +346,7 @@ Public Class MelriZaEditorObjectsTests
         Return MelriZaCommonModule.ControlCache(opened).Values.OrderBy(Function(c) c.tipo).ToList()
     End Function
 
-    Private Shared Function Grid(ByVal properties As MelriZa.frmProperties, ByVal name As String) As DataGridView
+    Friend Shared Function Grid(ByVal properties As MelriZa.frmProperties, ByVal name As String) As DataGridView
         Return CType(GetType(MelriZa.frmProperties).GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(properties), DataGridView)
     End Function
 

@@ -22,6 +22,8 @@ Public Class MelriZaPollingTests
     Public Sub Dispose() Implements IDisposable.Dispose
         ApplicationRuntime.PollingModule.StopCommunication()
         MelriZaDisplayTests.ClosePages()
+        AppContext.AppContext.LanguageData.Reset()
+        MelriZaCommonModule.CreatedTicks = 0
         Environment.CurrentDirectory = Path.GetDirectoryName(folder)
     End Sub
 
@@ -97,6 +99,79 @@ Public Class MelriZaPollingTests
         Next
         Assert.True(measure.RisultatoUltimaLettura)
         Assert.Equal(42UL, measure.Valore_ULONG_DaDevice)
+    End Sub
+
+    ' Behind the key (the rights set here): a page of a measure on RPM, a memory value (5 bytes at
+    ' &H4000 shown as Text (ASCII)) and a memory dump (32 bytes at &H4100), made from the popup and
+    ' the properties window, saved and opened again on line, then polled: each shows what was
+    ' read, and the measure goes on updating after them. Without the rights the dump shows #.
+    <Fact>
+    Public Sub MemoryValueAndDumpShowWhatThePollReadAndTheMeasureGoesOn()
+        MelriZaEditorObjectsTests.WriteEngineDevice()
+        ' The ECU: static table at &H3000 (its start at address 0), entry 0 (RPM) a byte at &H2000.
+        WriteEcuMemory(0, {0, 0, &H30, 0})
+        WriteEcuMemory(&H3000, {0, &H20, 0, 0, 1, 0})
+        WriteEcuMemory(&H2000, {42})
+        WriteEcuMemory(&H4000, Text.Encoding.ASCII.GetBytes("HELLO"))
+        WriteEcuMemory(&H4100, Enumerable.Range(&H41, 32).Select(Function(b) CByte(b)).ToArray())
+        Dim slot As Integer = MelriZa.ActiveWindowProvider.NewDisplayPage("PAGE")
+        Dim page As VEAXKUri1SumupvQThgK.DisplayController = MelriZaCommonModule.ItemControllers(slot)
+        page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, 43, 21, 0))
+        MelriZaEditorObjectsTests.AddThroughPicker(page, "WINEDITOR_POPUP_MEASURE", Sub(picker) MelriZaEditorObjectsTests.TickChannel(picker, "RPM"))
+        For Each add As String In {"WINEDITOR_POPUP_MEMORYADDRESS", "WINEDITOR_POPUP_MEMORYDUMP"}
+            page.OnAreaMouseDown(page.ContentPanel, New MouseEventArgs(MouseButtons.Right, 1, If(add = "WINEDITOR_POPUP_MEMORYDUMP", 43, 163), If(add = "WINEDITOR_POPUP_MEMORYDUMP", 141, 21), 0))
+            MelriZaEditorObjectsTests.AddThroughPicker(page, add, Sub(picker)
+                                                                      picker.ListaDevice.Rows(0).Selected = True
+                                                                      picker.SelezioneOk()
+                                                                  End Sub)
+        Next
+        Dim made As List(Of TalvaLor.CtrlWinClass) = MelriZaCommonModule.ControlCache(slot).Values.OrderBy(Function(c) c.tipo).ToList()
+        ' The memory value's address, size (item 5 of 1 to 8) and conversion (Text (ASCII), item 4).
+        made.ForEach(Sub(c) c.Selected = False)
+        Dim properties As MelriZa.frmProperties = MelriZaEditorObjectsTests.OpenProperties(made(1))
+        Dim rows As DataGridViewRowCollection = MelriZaEditorObjectsTests.Grid(properties, "_mainGrid").Rows
+        rows(3).Cells(0).Value = "0x4000"
+        ' A new address takes its variable's size (none: 1); the size is chosen after it.
+        properties.Apply_gen(False)
+        rows = MelriZaEditorObjectsTests.Grid(properties, "_mainGrid").Rows
+        rows(4).Cells(0).Value = CType(rows(4).Cells(0), DataGridViewComboBoxCell).Items(4).ToString
+        Dim conversion As DataGridViewCell = MelriZaEditorObjectsTests.Grid(properties, "_scalingGrid").Rows(10).Cells(0)
+        conversion.Value = CType(conversion, DataGridViewComboBoxCell).Items(4).ToString
+        properties.Apply_gen(True)
+        made(1).Selected = False
+        ' The dump's address and size.
+        properties = MelriZaEditorObjectsTests.OpenProperties(made(2))
+        rows = MelriZaEditorObjectsTests.Grid(properties, "_mainGrid").Rows
+        rows(3).Cells(0).Value = "0x4100"
+        rows(5).Cells(0).Value = "32"
+        properties.Apply_gen(True)
+        Assert.Equal({5, 1024}, {made(1).VarAddressAndSize.VarSource.CustomSize(False), CInt(made(1).CustomConversionANDType)})
+        made = MelriZaEditorObjectsTests.SavedAndOpenedAgain(slot, Sub()
+                                                                       ApplicationRuntime.PollingModule.ConnectToServer(AppContext.AppContext.Devices(0))
+                                                                       MelriZaCommonModule.IsGridVisible = AppContext.AppContext.Devices(0).Connected
+                                                                   End Sub)
+        page = MelriZaCommonModule.ItemControllers(made(0).windowindex)
+        CalibrationTools.RefreshUpdatableState()
+        ApplicationRuntime.PollingModule.RefreshEnabledDeviceTables()
+        ' The rights, kept: the server check (which reads the key again) not due while polling.
+        MelriZaCommonModule.CreatedTicks = Integer.MaxValue
+        AccessControl.EditPermissions.CanReadStrings = True
+        AccessControl.EditPermissions.CanReadTables = True
+        Dim measure As MelriZa.Controllo_tipo_misura = CType(page.ControlsByKey(made(0).MyKeyInCollection), MelriZa.Controllo_tipo_misura)
+        Dim value As MelriZa.Controllo_tipo_misura = CType(page.ControlsByKey(made(1).MyKeyInCollection), MelriZa.Controllo_tipo_misura)
+        Dim dump As DataGridView = CType(page.ControlsByKey(made(2).MyKeyInCollection), MelriZa.Controllo_tipo_memorydump).MyDump
+        MelriZaEditorObjectsTests.Poll(Function() value.MyValue.Text.Trim() = "HELLO")
+        Assert.Equal("48454C4C4F", made(1).DatoHex_Originale)
+        Assert.Equal("HELLO", value.MyValue.Text.Trim())
+        Assert.Equal({"4142434445464748494A4B4C4D4E4F50", "ABCDEFGHIJKLMNOP"}, {CStr(dump.Rows(0).Cells(0).Value), CStr(dump.Rows(0).Cells(1).Value)})
+        Assert.Equal("QRSTUVWXYZ[\]^_`", CStr(dump.Rows(1).Cells(1).Value))
+        ' RPM at 43.
+        WriteEcuMemory(&H2000, {43})
+        MelriZaEditorObjectsTests.Poll(Function() measure.MyValue.Text.Trim() = "43")
+        Assert.Equal("43", measure.MyValue.Text.Trim())
+        AccessControl.EditPermissions.SetEditEnabled(False)
+        MelriZaEditorObjectsTests.Poll(Function() CStr(dump.Rows(0).Cells(0).Value).StartsWith("#"))
+        Assert.Equal(New String("#"c, 32), CStr(dump.Rows(0).Cells(0).Value))
     End Sub
 
 End Class

@@ -28,9 +28,10 @@ Public Module EditPermissions
             Return CanEdit
         End Get
     End Property
+    ''' <summary>Showing memory dumps (control type 13), which the poll reads with CanReadTables.</summary>
     Public ReadOnly Property TextUpdatesAllowed As Boolean
         Get
-            Return CanEdit
+            Return CanReadTables
         End Get
     End Property
     Public ReadOnly Property EditFromCommunicationEnabled As Boolean

@@ -173,9 +173,9 @@ Partial Friend Class DisplayController
 
                         Select Case CtrlMsg.tipo
 
-                            ' Type 103 is formatted here exactly like Misura and gets its own
-                            ' display branch below.
-                            Case TalvaLor.MiscEnum.TipoControllo.Misura, CType(103, TalvaLor.MiscEnum.TipoControllo)
+                            ' Types 11 (memory value) and 103 are formatted here exactly like
+                            ' Misura; 103 gets its own display branch below.
+                            Case TalvaLor.MiscEnum.TipoControllo.Misura, CType(11, TalvaLor.MiscEnum.TipoControllo), CType(103, TalvaLor.MiscEnum.TipoControllo)
 
                                 dbl_valore_stringa = FormatValue(CtrlMsg)
 
@@ -472,7 +472,7 @@ Partial Friend Class DisplayController
                                     ReportErrorReason(CtrlMsg)
                                 End If
 
-                            Case TalvaLor.MiscEnum.TipoControllo.Misura
+                            Case TalvaLor.MiscEnum.TipoControllo.Misura, CType(11, TalvaLor.MiscEnum.TipoControllo)
                                 Dim uiCtrlMsg As MelriZa.Controllo_tipo_misura
                                 Dim PropScrit As Boolean
 
