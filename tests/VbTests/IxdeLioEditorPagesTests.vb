@@ -219,4 +219,58 @@ Public Class IxdeLioEditorPagesTests
         Assert.Equal("The name is already used.", shown)
         Assert.Equal(1, Save(window, "TWINS").Tables("CalibrationFormulas").Select("ID = 'F1'").Length)
     End Sub
+    ''' <summary>
+    ''' The interface key's programming right (byte 15, bit 1) in every key read of this process while a test holds the
+    ''' patch (Harmony): the stand-in's key grants nothing, and the page reads the key anew each time.
+    ''' </summary>
+    Public Shared Sub GrantProgramming(ByRef arrayAutorizzazioni As Byte())
+        arrayAutorizzazioni(15) = arrayAutorizzazioni(15) Or CByte(2)
+    End Sub
+
+    <Fact>
+    Public Sub TheMemoryMapPagesAreasKeepTheirOwnValuesBehindTheKey()
+        Assert.Equal(0, data.Run("/CREATE MMAP 5"))
+        Dim harmony As New HarmonyLib.Harmony(NameOf(IxdeLioEditorPagesTests))
+        harmony.Patch(GetType(TalvaLor.SyneBex).GetMethod("SCO_LeggiAutorizzazioni"), postfix:=New HarmonyLib.HarmonyMethod(GetType(IxdeLioEditorPagesTests).GetMethod(NameOf(GrantProgramming))))
+        Try
+            Dim window As Form = editor.OpenWindow("MMAP")
+            CType(Member(window, "ExpertMode"), ToolStripItem).PerformClick()
+            Dim page As TabPage = CType(Member(window, "TabPageMemoryMap"), TabPage)
+            CType(Member(window, "MainTabs"), TabControl).SelectedTab = page
+            Application.DoEvents()
+            Dim map As Control = page.Controls(0)
+            Dim box = Function(name As String) CType(Member(map, name), TextBox)
+            Dim mode As ComboBox = CType(Member(map, "ModeComboBox"), ComboBox)
+            ' The template's area: its ID, mode (main calibration), start, size and groups.
+            Assert.Equal({"TAB", "0x1000", "e(256)"}, {box("IDBox").Text, box("XA_AMMStartAddress").Text, box("XAV_SizeBox").Text})
+            Assert.Equal({4, 1}, {mode.Items.Count, mode.SelectedIndex})
+            Dim tabs As Object = Member(map, "MM_tabControl")
+            For Each group As String() In {({"CalibrationEditingTab", "MMAddressGB"}), ({"MMainCalibrationParametersTab", "MainCalibrationParametersGroup"})}
+                tabs.SelectedTab = Member(map, group(0))
+                Application.DoEvents()
+                Assert.True(CType(Member(map, group(1)), Control).Visible, group(1))
+            Next
+            Dim type = Sub(name As String, text As String)
+                           box(name).Text = text
+                           Raise(map, If(name = "IDBox", "IDBox_LostFocus", "XA_FlashStartAddress_EvidenziaNome_LostFocus"), box(name))
+                       End Sub
+            type("XA_AMMStartAddress", "0x1100")
+            ' An area added and filled, then the first chosen again (the navigator's position box) and its boxes left untyped.
+            Dim add As ToolStripItem = CType(Member(map, "BindingNavigatorAddNewItem"), ToolStripItem)
+            add.PerformClick()
+            type("IDBox", "LRN")
+            type("XA_AMMStartAddress", "0x4000")
+            CType(Member(map, "MemoryMapNavigatorPositionItem"), ToolStripItem).Text = "1"
+            Assert.Equal({"TAB", "0x1100"}, {box("IDBox").Text, box("XA_AMMStartAddress").Text})
+            type("IDBox", box("IDBox").Text)
+            type("XA_AMMStartAddress", box("XA_AMMStartAddress").Text)
+            ' A second Add works: the first one's lock has ended.
+            add.PerformClick()
+            Assert.Equal(3, CType(Member(map, "MemoryMapNavigator"), BindingNavigator).BindingSource.Count)
+            Dim areas As DataRow() = Save(window, "MMAP").Tables("MemoryMap").Rows.Cast(Of DataRow).Take(2).ToArray()
+            Assert.Equal({"TAB", "0x1100", "LRN", "0x4000"}, areas.SelectMany(Function(r) {CStr(r("ID")), CStr(r("XA_AMMStartAddress"))}).ToArray())
+        Finally
+            harmony.UnpatchAll(NameOf(IxdeLioEditorPagesTests))
+        End Try
+    End Sub
 End Class

@@ -277,11 +277,12 @@ Partial Public Class Memory_Control
         ' Moves to the last index, which is the row just added.
         MemoryMapNavigator.BindingSource.Position = DeviceDataSet.Tables("MemoryMap").Rows.Count - 1
         SetDirtyThings(False)
-        ' The lock is requested before the record is loaded into the controls. The handlers here
+        ' The lock is held while the record is loaded into the controls. The handlers here
         ' return early while myLockGrid is set.
         myLockGrid = True
         SetChangedflag(True)
         LeggiValoriRecordMemoryMap()
+        myLockGrid = False
         VerificaVisibilityButtonsMemoryControl()
     End Sub
 
@@ -300,6 +301,7 @@ Partial Public Class Memory_Control
             myLockGrid = True
             SetChangedflag(True)
             LeggiValoriRecordMemoryMap()
+            myLockGrid = False
         End If
         ' Hiding the tab also runs when the list was already empty and nothing was deleted.
         If MemoryMapNavigator.BindingSource.List.Count = 0 Then MainTab.Visible = False

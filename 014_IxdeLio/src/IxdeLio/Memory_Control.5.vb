@@ -398,6 +398,11 @@ Partial Public Class Memory_Control
         MMainCalibrationParametersTab.Text =
             GetLangItem("frmDeviceEditor", "FRAME_MM_MAINCALIBRATIONPARAMETERS")
         MSRecordTab.Text = GetLangItem("frmDeviceEditor", "FRAME_MM_SRecord")
+        ' The mode list's index is the area's CalibrationType: 0 binary, then the calibration
+        ' categories 1 main, 2 learn, 3 setup.
+        For mode As Integer = 0 To 3
+            ModeComboBox.Items.Add(GetLangItem("frmDeviceEditor", "LISTCATEGORY" & mode))
+        Next
 
         ' From here on the panel's handlers store what is typed.
         MMReadyToWork = True
