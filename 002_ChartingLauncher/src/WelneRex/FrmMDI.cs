@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
 using System.IO;
+using System.Linq;
 using System.Reflection;
 using System.Runtime.InteropServices;
 using System.Windows.Forms;
@@ -293,10 +294,10 @@ namespace WelneRex
 
             pollTimer.Enabled = true;
 
-            // A non-empty path that loaded no series leaves the form hidden and raises the quit
-            // flag, so the next timer tick closes it. An empty path never takes this branch, so
-            // launching without a file keeps the window open and prompts later.
-            if (FileDaAprire != "" && chart.GetSeriesCount() == 0)
+            // An existing path that loaded no series leaves the form hidden and raises the quit
+            // flag, so the next timer tick closes it. An empty or missing path never takes this
+            // branch, so launching without a file keeps the window open and prompts later.
+            if (initialFileOpened && chart.GetSeriesCount() == 0)
             {
                 Visible = false;
                 ProjectLibrary.extern_pending_quit = true;
@@ -986,7 +987,7 @@ namespace WelneRex
 
                 if (Application.OpenForms.Count > 1)
                 {
-                    foreach (Form openForm in Application.OpenForms)
+                    foreach (Form openForm in Application.OpenForms.Cast<Form>().ToList())
                     {
                         // Forms are matched by Name, so any other form that also has this form's
                         // Name is left open.
@@ -2136,9 +2137,8 @@ namespace WelneRex
                 ProjectLibrary.extern_pending_windowstate_received = true;
                 try
                 {
-                    // WParam carries the window-state code. A failed conversion still leaves the
-                    // received flag set, so the timer applies whatever value was stored before.
-                    ProjectLibrary.extern_pending_windowstate_val = Convert.ToInt32(m.WParam);
+                    // WParam carries the window-state code.
+                    ProjectLibrary.extern_pending_windowstate_val = m.WParam.ToInt32();
                 }
                 catch (Exception EX)
                 {
