@@ -165,10 +165,9 @@ namespace bravelia.ASAP2
 				if (_Format?.Length > 0)
 					return _Format;
 
-				// Stores the inherited format in _Format, so later reads return it even if the
-				// compu method changes. After that first read IsFormatNotSet is false, because
-				// _Format is no longer null.
-				return _Format = RefCompuMethod?.Format;
+				// Falls back to the compu method's format without storing it, so a changed
+				// conversion is seen on the next read and IsFormatNotSet is unaffected.
+				return RefCompuMethod?.Format;
 			}
 			set => _Format = value;
 		}
