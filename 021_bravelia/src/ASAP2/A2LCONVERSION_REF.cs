@@ -75,6 +75,7 @@ namespace bravelia.ASAP2
                 // conversion name.
                 mRefCompuMethod = null;
                 mUnit = null;
+                mDecimalCount = -1;
                 mConversion = value;
             }
         }
@@ -141,10 +142,10 @@ namespace bravelia.ASAP2
         [TypeConverter(typeof(TCFormatRef))]
         public string Format
         {
-            // When no format is set, the compu method's format is copied into mFormat and reused
-            // on later reads.
-            get { return (mFormat?.Length > 0) ? mFormat : mFormat = RefCompuMethod?.Format; }
-            set { mFormat = value; }
+            // When no format is set, the compu method's format is returned without storing it, so a
+            // changed conversion is seen on the next read.
+            get { return (mFormat?.Length > 0) ? mFormat : RefCompuMethod?.Format; }
+            set { mFormat = value; mDecimalCount = -1; }
         }
 
         [Browsable(false)]
