@@ -379,7 +379,7 @@ namespace bravelia.ASAP2
 								// increment is shown.
 								if (ad.RefCompuMethod.ConversionType != CONVERSION_TYPE.TAB_NOINTP && ad.RefCompuMethod.ConversionType != CONVERSION_TYPE.TAB_VERB)
 								{
-									sb.Append($"Increment:\t{ad.RefCompuMethod.GetMinIncrement(ad.LowerLimit, ad.UpperLimit, A2LCONVERSION_REF.getDecimalCount(ad.Format), recordLayout.FncValues.DataType)} {axUnit}\n");
+									sb.Append($"Increment:\t{ad.RefCompuMethod.GetMinIncrement(ad.LowerLimit, ad.UpperLimit, A2LCONVERSION_REF.getDecimalCount(ad.Format), recordLayout.AxisPts[i].DataType)} {axUnit}\n");
 								}
 							}
 							sb.Append($"Limits:\t\t{ad.LowerLimit}..{ad.UpperLimit} {axUnit}\n");
