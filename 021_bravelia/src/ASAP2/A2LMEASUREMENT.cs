@@ -581,9 +581,8 @@ namespace bravelia.ASAP2
                         A2LIF_DATA ifData = getNode<A2LIF_DATA>(false);
                         if (ifData == null)
                         {
-                            // This assignment sets both Content and this measurement's own Name to
-                            // A2LC_XCP.
-                            ifData = new A2LIF_DATA(-1) { Content = Name = A2LC_XCP };
+                            // This assignment sets Content to A2LC_XCP.
+                            ifData = new A2LIF_DATA(-1) { Content = A2LC_XCP };
                             addChild(ifData);
                         }
                         ifData.addChild(presetDAQEvent);
