@@ -21,7 +21,7 @@ namespace bravelia.ASAP2
 		{
 			Offsets = (int[])DEFAULT_OFFSETS.Clone();
 			EndLine = startLine;
-			Type = A2LType.MEMORY_SEGMENT;
+			Type = A2LType.MEMORY_LAYOUT;
 			PrgType = parse2Enum<PRG_TYPE>(parameterList[offset++], parser);
 			Address = (uint)parameterList[offset++].parse2IntVal();
 			Size = (uint)parameterList[offset++].parse2IntVal();
