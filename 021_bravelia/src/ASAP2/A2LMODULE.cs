@@ -203,7 +203,7 @@ namespace bravelia.ASAP2
                 }
 
                 // add vardef addresses if defined
-                A2LVARIANT_CODING varCoding = parent.getNode<A2LMODULE>()?.getNode<A2LVARIANT_CODING>(false);
+                A2LVARIANT_CODING varCoding = getNode<A2LVARIANT_CODING>(false);
                 if (varCoding != null)
                 {
                     foreach (A2LVAR_CHARACTERISTIC child in varCoding.enumChildNodes<A2LVAR_CHARACTERISTIC>())
