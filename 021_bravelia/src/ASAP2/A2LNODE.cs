@@ -263,7 +263,7 @@ namespace bravelia.ASAP2
         /// <summary>
         /// Byte sizes indexed like mMappedAlignDesc, with one more entry for index 6.
         /// </summary>
-        internal static readonly int[] mMappedByteSize = new int[] { 1, 2, 4, 4, 4, 8, 2 };
+        internal static readonly int[] mMappedByteSize = new int[] { 1, 2, 4, 4, 8, 8, 2 };
 
         #endregion
 
@@ -278,9 +278,8 @@ namespace bravelia.ASAP2
         }
 
         /// <summary>
-        /// Copy constructor used by reflection for each child. With a given parent the child list
-        /// is shared by reference rather than copied; only a copy at the top, with no parent given,
-        /// rebuilds the tree. Start and end lines are not copied and stay -1, so findNode(int)
+        /// Copy constructor used by reflection for each child. The child list is rebuilt at every
+        /// level, so the copy shares no nodes with the original. Start and end lines are not copied and stay -1, so findNode(int)
         /// never finds a copy.
         /// </summary>
         protected internal A2LNODE(A2LNODE node, A2LNODE parent)
@@ -291,12 +290,6 @@ namespace bravelia.ASAP2
             Parent = parent ?? node.Parent;
             if (node.Childs == null)
                 return;
-
-            if (parent != null)
-            {
-                Childs = node.Childs;
-                return;
-            }
 
             Childs = new List<A2LNODE>();
             foreach (A2LNODE child in node.Childs)
@@ -1260,8 +1253,7 @@ namespace bravelia.ASAP2
         }
 
         /// <summary>
-        /// Joins the names from the root down to this node with slashes. The delimiter argument is
-        /// never used, so the separator is always '/'.
+        /// Joins the names from the root down to this node with the given delimiter.
         /// </summary>
         public string getContext(char delimiter)
         {
@@ -1269,7 +1261,7 @@ namespace bravelia.ASAP2
             A2LNODE node = this;
             while (node != null)
             {
-                sb.Insert(0, node.Name + "/");
+                sb.Insert(0, node.Name + delimiter);
                 node = node.Parent;
             }
             if (sb.Length > 0)
