@@ -137,9 +137,11 @@ namespace bravelia.ASAP2
                                     project.CharDict.TryGetValue(this.References[i], out A2LRECORD_LAYOUT_REF characteristic);
                                     namedNode = characteristic;
                                     break;
-                                // Virtual characteristic names never resolve, so they are all
-                                // removed from References.
+                                // Virtual characteristic names resolve through the characteristic
+                                // dictionary.
                                 case A2LType.VIRTUAL_CHARACTERISTIC:
+                                    project.CharDict.TryGetValue(this.References[i], out A2LRECORD_LAYOUT_REF virtChar);
+                                    namedNode = virtChar;
                                     break;
                                 case A2LType.BLOB:
                                 // Lookup order is measurement, then characteristic, then blob; the
