@@ -29,6 +29,8 @@ namespace bravelia.ASAP2
             // NaN marks limits that were never given, distinct from a limit of zero.
             this.lowerLimit = double.NaN;
             this.upperLimit = double.NaN;
+            this.lowerLimitEx = double.NaN;
+            this.upperLimitEx = double.NaN;
         }
 
         [DefaultValue(typeof(ushort), "0")]
