@@ -41,7 +41,7 @@ namespace bravelia.ASAP2
 		static A2LParser()
 		{
 			var asap2PrsVer = Extensions.AppVersion;
-			Version = string.Format("{0}.{1}.{2}", asap2PrsVer?.Major, asap2PrsVer?.MajorRevision, asap2PrsVer?.Build);
+			Version = string.Format("{0}.{1}.{2}", asap2PrsVer?.Major, asap2PrsVer?.Minor, asap2PrsVer?.Build);
 		}
 
 		public A2LParser()
@@ -445,6 +445,7 @@ namespace bravelia.ASAP2
 									onParserMessage(new ParserEventArgs(curInfo.Node, MessageType.Warning, string.Format(Resources.strNodeNameNotConform, currentLine, type, sToken)));
 								}
 							}
+							nodeDeleted = false;
 							curInfo = (nodeStack.Count > 0) ? nodeStack.Peek() : NodeInfo.m_EmptyInfo;
 						}
 						sbToken.Clear();
@@ -564,7 +565,7 @@ namespace bravelia.ASAP2
 							foreach (string constName in mod_par.SystemConstants.Keys)
 							{
 								if (!string.IsNullOrEmpty(bravelia.ASAP2.Helpers.CToCSharpMath.getFunction(constName)))
-									onParserMessage(new ParserEventArgs(node, MessageType.Warning, string.Format(Resources.strConstNameIsReserved, node.Name)));
+									onParserMessage(new ParserEventArgs(node, MessageType.Warning, string.Format(Resources.strConstNameIsReserved, constName)));
 							}
 						}
 						else if (node is A2LAXIS_DESCR ad)
