@@ -474,7 +474,7 @@ namespace bravelia.ASAP2
                         // in this layout never write into the shared module-wide array; later
                         // ALIGNMENT keywords then edit that copy.
                         if (Alignments_ == null)
-                            Alignments_ = (int[])Alignments.Clone();
+                            Alignments = (int[])Alignments.Clone();
                         switch (i1)
                         {
                             case A2LC_AlByte: Alignments_[0] = (int)parameterList[idx++].parse2IntVal(); break;
@@ -510,8 +510,9 @@ namespace bravelia.ASAP2
                         FixNoAxisPts[paramToInt(i1)] = (int)parameterList[idx++].parse2IntVal();
                         break;
                     case "SRC_AD":
+                        idx2 = paramToInt(i1);
                         pos = parseLayoutPos(parser, layoutPositions, parameterList[idx++]);
-                        SrcAddress[paramToInt(i1)] = new NoAxisPtsLayoutDesc(i1, pos, parse2Enum<DATA_TYPE>(parameterList[idx++], parser, false));
+                        SrcAddress[idx2] = new NoAxisPtsLayoutDesc(i1, pos, parse2Enum<DATA_TYPE>(parameterList[idx++], parser, false), idx2);
                         break;
                     case "AXIS_R":
                         idx2 = paramToInt(i1);
