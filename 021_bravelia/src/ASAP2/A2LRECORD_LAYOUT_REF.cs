@@ -174,7 +174,7 @@ namespace bravelia.ASAP2
         /// Checks the extended limits first. The plain limits are checked only when the extended
         /// ones pass and differ from them, so a value outside the plain limits but inside the
         /// extended ones is flagged by the second call. The data type comes from the layout's
-        /// function values; the dt argument is not used.
+        /// function values; the dt argument is used only when no layout is found.
         /// </summary>
         public string toStringValue(double rawValue, ValueObjectFormat format, DATA_TYPE dt,
             out bool lowerLimitViolated, out bool upperLimitViolated, out bool lowerLimitExViolated, out bool upperLimitExViolated)
@@ -182,7 +182,8 @@ namespace bravelia.ASAP2
             var numberOfDecimals = DecimalCount;
             var compuMethod = RefCompuMethod;
             var layout = RefRecordLayout;
-            var res = toStringValue(rawValue, format, layout.FncValues.DataType, compuMethod, numberOfDecimals,
+            var dataType = layout != null ? layout.FncValues.DataType : dt;
+            var res = toStringValue(rawValue, format, dataType, compuMethod, numberOfDecimals,
                 LowerLimitEx, UpperLimitEx, out lowerLimitExViolated, out upperLimitExViolated);
             lowerLimitViolated = lowerLimitExViolated;
             upperLimitViolated = upperLimitExViolated;
@@ -191,7 +192,7 @@ namespace bravelia.ASAP2
             if (lowerLimitExViolated || upperLimitExViolated || ((LowerLimitEx == LowerLimit) && (UpperLimitEx == UpperLimit)))
                 return res;
 
-            return toStringValue(rawValue, format, layout.FncValues.DataType, compuMethod, numberOfDecimals,
+            return toStringValue(rawValue, format, dataType, compuMethod, numberOfDecimals,
                 LowerLimit, UpperLimit, out lowerLimitViolated, out upperLimitViolated);
         }
 
