@@ -45,8 +45,8 @@ namespace bravelia.ASAP2.Formulas {
             string formula = removeWhiteSpaces(_formula);
             if (string.IsNullOrEmpty(formula)) return;
             if (!isArithmetic(formula)) return;
-            if (parser != null && checkBracketCount(formula) != -1)
-                parser.onParserMessage(new ParserEventArgs(parser.Project, MessageType.Error, string.Format(Properties.Resources.strFailedSCBracketsCount, formula)));
+            if (checkBracketCount(formula) != -1)
+                parser?.onParserMessage(new ParserEventArgs(parser.Project, MessageType.Error, string.Format(Properties.Resources.strFailedSCBracketsCount, formula)));
             else {
                 if (hashForms.TryGetValue(formula, out string ident_existing)) {
                     // Both identifiers refer to the same FormulasObject instance, so an inverse
@@ -112,7 +112,7 @@ namespace bravelia.ASAP2.Formulas {
                 compilerParameters.GenerateInMemory = true;
                 compilerParameters.ReferencedAssemblies.AddRange(new string[] { "System.dll", Path.Combine(exePath, Path.GetFileName(thisAssembly.Location)) });
                 CompilerResults compile = codeProvider.CompileAssemblyFromSource(compilerParameters, new string[] { code });
-                if (compile.Errors?.Count > 0) {
+                if (compile.Errors != null && compile.Errors.HasErrors) {
                     File.WriteAllText(fileName, code);
                     parser?.showFile(fileName);
                     foreach (CompilerError err in compile.Errors)
@@ -124,7 +124,8 @@ namespace bravelia.ASAP2.Formulas {
         }
 
         /// <summary>
-        /// Generates one class per distinct formula text, named from a running counter starting at
+        /// Generates one class per distinct formula text (a compute text that is also another
+        /// formula's inverse may get a second class), named from a running counter starting at
         /// 0, then compiles everything in one assembly. The finally block clears the pending lists
         /// even when compilation fails, so every call starts empty.
         /// </summary>
@@ -141,7 +142,7 @@ namespace bravelia.ASAP2.Formulas {
                 int counter = 0;
                 foreach (var f in this.formulasByIdentifier) {
                     FormulasObject fobj = f.Value;
-                    if (!code2Name.ContainsKey(fobj.ComputeFormula)) {
+                    if (!code2Name.ContainsKey(fobj.ComputeFormula) || (fobj.InverseFormula != null && !code2Name.ContainsKey(fobj.InverseFormula))) {
                         // The header is emitted once, either by analyseConstants or here before
                         // the first formula.
                         if (sb.Length == 0) sb.AppendLine(Properties.Resources.strFormulaAssemblyHeader);
@@ -201,10 +202,10 @@ namespace bravelia.ASAP2.Formulas {
                         IEvaluator ev = (IEvaluator)Activator.CreateInstance(assembly.GetType(string.Format(Properties.Resources.strFormulaNS + Properties.Resources.strFormulaName, realName)));
                         IEvaluator iev = null;
                         if (fobj.InverseFormula != null) {
-                            // The inverse was given a counter name in the same pass, so this
-                            // lookup finds it whenever the compute formula was compiled.
-                            code2Name.TryGetValue(fobj.InverseFormula, out realName);
-                            iev = (IEvaluator)Activator.CreateInstance(assembly.GetType(string.Format(Properties.Resources.strFormulaNS + Properties.Resources.strFormulaName, realName)));
+                            // The inverse normally got a counter name in the same pass; if it
+                            // has none, no inverse evaluator is created.
+                            if (code2Name.TryGetValue(fobj.InverseFormula, out realName))
+                                iev = (IEvaluator)Activator.CreateInstance(assembly.GetType(string.Format(Properties.Resources.strFormulaNS + Properties.Resources.strFormulaName, realName)));
                         }
                         this[identifier] = new A2LFormula(ev, iev);
                     }
