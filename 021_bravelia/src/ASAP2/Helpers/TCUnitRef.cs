@@ -33,7 +33,7 @@ namespace bravelia.ASAP2.Helpers {
                     // of their own.
                     if (convRef is A2LCHARACTERISTIC characteristic) {
                         foreach (A2LAXIS_DESCR axisDescr in characteristic.enumChildNodes<A2LAXIS_DESCR>())
-                            uniqueUnits[axisDescr.Unit] = null;
+                            if (!string.IsNullOrEmpty(axisDescr.Unit)) uniqueUnits[axisDescr.Unit] = null;
                     }
                 }
             }
