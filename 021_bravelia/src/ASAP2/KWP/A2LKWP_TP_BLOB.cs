@@ -97,9 +97,9 @@ namespace bravelia.ASAP2.KWP
             List<SECURITY_ACCESS> secItems = new List<SECURITY_ACCESS>();
             // The second token decides the layout. If it parses as a KWP_VERSION, the newer layout
             // follows: byte order, then keyword sections. Otherwise the token is the ECU address
-            // of the older positional layout. Enum.TryParse also accepts numeric strings, so a
-            // plain number here can take the first path.
-            if (System.Enum.TryParse(rnd, out mVersionType))
+            // of the older positional layout. Only a defined member name is accepted, so a
+            // plain number here takes the second path.
+            if (System.Enum.IsDefined(typeof(KWP_VERSION), rnd) && System.Enum.TryParse(rnd, out mVersionType))
             {
                 ByteOrder = this.parse2Enum<BYTEORDER_TYPE>(parameterList[index++], parser, false);
 
@@ -167,9 +167,9 @@ namespace bravelia.ASAP2.KWP
                 // In the older layout the token already read as rnd holds the ECU address.
                 ECUAddress = (ushort)rnd.parse2IntVal();
                 TesterAddress = (ushort)parameterList[index++].parse2IntVal();
-                // The stimulation token is skipped without being read, and the mode is always set
+                // The 5-baud keyword sets _5Baud; any other stimulation token sets the mode
                 // to _WuP.
-                StimulationMode = KWP_STIMULATION_MODE._WuP; index++;
+                StimulationMode = parameterList[index++] == A2LC_STIMULATION5BAUD ? KWP_STIMULATION_MODE._5Baud : KWP_STIMULATION_MODE._WuP;
                 ByteOrder = this.parse2Enum<BYTEORDER_TYPE>(parameterList[index++], parser, false);
                 // Only the exact text "1" counts as true.
                 StartDiagWithoutBdSwitch = parameterList[index++] == "1";
