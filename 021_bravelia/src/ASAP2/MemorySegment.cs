@@ -209,7 +209,7 @@ namespace bravelia.ASAP2
             // Uninitialized memory never matches.
             if (!IsInitialized)
                 return false;
-            if ((Int64)addr + str.Length >= Address + Size)
+            if ((Int64)addr + str.Length > Address + Size)
                 return false;
             try
             {
@@ -229,9 +229,9 @@ namespace bravelia.ASAP2
             if (address >= Address && address < endAddress)
                 return true;
             // An address of UInt32.MaxValue is checked on its own, with len ignored; otherwise the
-            // end one past the request must fall inside the segment, ends included.
+            // end one past the request must lie above the segment start and not beyond its end.
             Int64 endAddressOffs = address == UInt32.MaxValue ? UInt32.MaxValue : address + len;
-            return endAddressOffs >= Address && endAddressOffs <= endAddress;
+            return endAddressOffs > Address && endAddressOffs <= endAddress;
         }
 
         public double getUsageInPercent(MemoryRangeList ranges)
@@ -257,7 +257,7 @@ namespace bravelia.ASAP2
                 if (memRange.Start <= (ulong)mmEndAddress && memRange.Next >= (ulong)mmStartAddress)
                 {
                     if (memRange.Start < (ulong)mmStartAddress)
-                        btMem += (long)memRange.Next - mmStartAddress;
+                        btMem += Math.Min((long)memRange.Next, mmEndAddress) - mmStartAddress;
                     else if (memRange.Next > (ulong)mmEndAddress)
                         btMem += mmEndAddress - (long)memRange.Start;
                     else
