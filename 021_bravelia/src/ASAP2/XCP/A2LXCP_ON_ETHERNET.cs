@@ -30,7 +30,7 @@ namespace bravelia.ASAP2.XCP
         {
             packetAlignment = XCP_PACKET_ALIGMENT.NotSet;
             Version = src.Version;
-            Address = "127.0.0.1";
+            Address = src.Address;
             Port = src.Port;
         }
 
