@@ -176,8 +176,8 @@ namespace bravelia.ASAP2.XCP
             // out of the text.
             A2LXCP_FRAMING frame = getNode<A2LXCP_FRAMING>(false);
             string framing = frame != null ? string.Format(", Framing(SYNC={0:X2}, ESC={1:X2})", frame.SYNC, frame.ESC) : string.Empty;
-            // Baudrate is printed unchanged, with a kBit/s label next to it.
-            return string.Format("XCPonSxI{0}, {1} kBit/s{2}{3}", getTsStr(), Baudrate, checksum, framing);
+            // Baudrate is converted from Bit/s and printed with a kBit/s label next to it.
+            return string.Format("XCPonSxI{0}, {1} kBit/s{2}{3}", getTsStr(), Baudrate / 1000.0, checksum, framing);
         }
 
         /// <summary>
