@@ -131,9 +131,9 @@ namespace bravelia.ASAP2.XCP
 		internal A2LXCP_PROTOCOL_LAYER(A2LXCP_PROTOCOL_LAYER src)
 		{
 			Version = src.Version;
-			// The timings array is shared with the source, so a change to one instance's elements
-			// shows in the other.
-			Timings = src.Timings;
+			// The timings array is copied, so a change to one instance's elements does not show
+			// in the other.
+			Timings = (ushort[])src.Timings.Clone();
 			MaxCTO = src.MaxCTO;
 			MaxDTO = src.MaxDTO;
 			MaxDTOStim = src.MaxDTOStim;
@@ -181,9 +181,9 @@ namespace bravelia.ASAP2.XCP
 			// stored as 255, not as 44.
 			MaxCTO = (byte)Math.Min(parameterList[i++].parse2IntVal(), byte.MaxValue);
 			MaxDTO = (ushort)Math.Min(parameterList[i++].parse2IntVal(), ushort.MaxValue);
-			// The last list entry is never read as a keyword. A keyword that takes an argument
+			// Every list entry up to the last is read as a keyword. A keyword that takes an argument
 			// reads the next entry through i++.
-			while (i < parameterList.Count - 1)
+			while (i < parameterList.Count)
 			{
 				// Unknown keywords are skipped one token at a time, so an argument that is not
 				// consumed is treated as a keyword on the next pass.
