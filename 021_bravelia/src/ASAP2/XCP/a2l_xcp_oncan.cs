@@ -324,10 +324,10 @@ namespace bravelia.ASAP2.XCP
                         #endregion
                 }
             }
-            // Warns when command and response IDs are equal with no broadcast fallback. This
-            // includes the case where both are still UInt32.MaxValue, meaning neither was given.
+            // Warns when the command or response ID is still UInt32.MaxValue, meaning it was not
+            // given, and there is no broadcast fallback.
             // Parsing still succeeds.
-            if (CANIDCmd == CANIDResp && CANIDBroadcast == UInt32.MaxValue)
+            if ((CANIDCmd == UInt32.MaxValue || CANIDResp == UInt32.MaxValue) && CANIDBroadcast == UInt32.MaxValue)
             {
                 parser.onParserMessage(new ParserEventArgs(this, MessageType.Warning, Resources.strMissingCmdRspID));
             }
