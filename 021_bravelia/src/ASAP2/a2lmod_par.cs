@@ -122,9 +122,9 @@ namespace bravelia.ASAP2
 
                         if (Childs == null)
                             Childs = new List<A2LNODE>();
-                        // Steps past the segment keyword so the layout constructor starts on the
-                        // segment's own data and advances i past what it reads.
-                        i++;
+                        // Steps back to the first data token, already read as the value, so the layout
+                        // constructor starts on the segment's own data and advances i past what it reads.
+                        i--;
                         var mem = new A2LMEMORY_LAYOUT(parser, StartLine, parameterList, ref i);
                         Childs.Add(mem);
                         // Backs up so the next loop pass, which reads a key and a value, lines up
