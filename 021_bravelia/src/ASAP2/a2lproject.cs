@@ -223,7 +223,7 @@ namespace bravelia.ASAP2
                     {
                         // A missing typedef only raises a warning. The instance is skipped and the
                         // build continues with the next one.
-                        parser.onParserMessage(new ParserEventArgs(td, MessageType.Warning, string.Format(ASAP2.Properties.Resources.strMissingTypedef, inst.TypedefName)));
+                        parser.onParserMessage(new ParserEventArgs(inst, MessageType.Warning, string.Format(ASAP2.Properties.Resources.strMissingTypedef, inst.TypedefName)));
                         continue;
                     }
 
