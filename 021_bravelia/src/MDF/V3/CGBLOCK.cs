@@ -234,16 +234,23 @@ namespace bravelia.MDF.V3
             // write comment
             if (!string.IsNullOrEmpty(Comment))
             {
-                // Without a comment the link keeps its previous value, which is 0 for a newly
-                // created block.
+                // Without a comment the link is 0.
                 commentLink = (UInt32)(new TXBLOCK(Comment)).writeBlock(bw);
+            }
+            else
+            {
+                commentLink = 0;
             }
             long lend = bw.BaseStream.Position;
             if (!isLast)
             {
                 // The next group starts right after this block and everything it owns; for the
-                // last group the link keeps its previous value.
+                // last group the link is 0.
                 nextCGBlockLink = (uint)lend;
+            }
+            else
+            {
+                nextCGBlockLink = 0;
             }
 
             bw.BaseStream.Position = lstart;
@@ -257,7 +264,10 @@ namespace bravelia.MDF.V3
             bw.Write((UInt16)CNBlocks.Count);
             bw.Write((UInt16)RecordSize);
             bw.Write((UInt32)RecordCount);
-            bw.Write(firstSRBlockLink);
+            if ((bw.BaseStream.Position - lstart) < BlockSize)
+            {
+                bw.Write(firstSRBlockLink);
+            }
             bw.BaseStream.Position = lend;
 
             return lstart;
