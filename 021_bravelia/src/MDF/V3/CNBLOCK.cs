@@ -171,7 +171,7 @@ namespace bravelia.MDF.V3
                     _noOfBits = noOfBits;
                     // The bit position is split into whole bytes and a remaining bit count. For
                     // example, bitOffset 19 with addOffset 0 gives AddOffset 2 and BitOffset 3.
-                    _additionalOffset = (ushort)((addOffset + bitOffset) / 8);
+                    _additionalOffset = (ushort)(addOffset + bitOffset / 8);
                     _bitOffset = (ushort)(bitOffset % 8);
 
 
@@ -401,9 +401,9 @@ namespace bravelia.MDF.V3
             bw.BaseStream.Position += BlockSize;
 
             // Block information for various enhancements
-            if (!string.IsNullOrEmpty(LongName)) { _longNameBlkLink = (uint)new TXBLOCK(LongName).writeBlock(bw); }
-            if (!string.IsNullOrEmpty(DisplayName)) { _displayNameBlkLink = (uint)new TXBLOCK(DisplayName).writeBlock(bw); }
-            if (!string.IsNullOrEmpty(Comment)) { _commentBlkLink = (uint)new TXBLOCK(Comment).writeBlock(bw); }
+            _longNameBlkLink = string.IsNullOrEmpty(LongName) ? 0 : (uint)new TXBLOCK(LongName).writeBlock(bw);
+            _displayNameBlkLink = string.IsNullOrEmpty(DisplayName) ? 0 : (uint)new TXBLOCK(DisplayName).writeBlock(bw);
+            _commentBlkLink = string.IsNullOrEmpty(Comment) ? 0 : (uint)new TXBLOCK(Comment).writeBlock(bw);
 
             if (CCBlock != null)
             {
@@ -414,9 +414,9 @@ namespace bravelia.MDF.V3
             if (CDBlock != null) { _cdBlockLink = (uint)CDBlock.writeBlock(bw); }
 
             long currentPos2 = bw.BaseStream.Position;
-            // The next channel is expected right after this block's children. For the last
-            // channel, the next-block link is left unchanged.
-            if (!isLast) _nextBlockLink = (uint)currentPos2;
+            // The next channel is expected right after this block's children. The last channel
+            // links to nothing.
+            _nextBlockLink = isLast ? 0 : (uint)currentPos2;
 
             bw.BaseStream.Position = currentPos;
             base.writeBlock(bw);
