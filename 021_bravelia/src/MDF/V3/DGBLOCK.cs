@@ -192,7 +192,7 @@ namespace bravelia.MDF.V3
 
             bw.BaseStream.Position = lstart;
             base.writeBlock(bw);
-            bw.Write(nextDGBlockLink);
+            bw.Write(isLast ? 0u : nextDGBlockLink);
             bw.Write(firstCGBlockLink);
             bw.Write(trBlockLink);
             bw.Write(dataLink);
