@@ -203,6 +203,8 @@ namespace bravelia.MDF.V3
    // The header sits at offset 64. Its children are written first, directly after the header's own
    // size, so that their offsets are known before the links are written.
    bw.BaseStream.Position = 64 + BlockSize;
+   this.commentLink = 0;
+   this.programSpecificDataLink = 0;
    if (!string.IsNullOrEmpty(Comment))
    {
     this.commentLink = (uint)bw.BaseStream.Position;
@@ -235,10 +237,14 @@ namespace bravelia.MDF.V3
    bw.Write(this.organization);
    bw.Write(this.project);
    bw.Write(this.subject);
-   bw.Write(this.timeStamp);
-   bw.Write(UTCOffset);
-   bw.Write((ushort)TimeQuality);
-   bw.Write(this.timerID);
+   if ((bw.BaseStream.Position - 64) < BlockSize)
+    bw.Write(this.timeStamp);
+   if ((bw.BaseStream.Position - 64) < BlockSize)
+    bw.Write(UTCOffset);
+   if ((bw.BaseStream.Position - 64) < BlockSize)
+    bw.Write((ushort)TimeQuality);
+   if ((bw.BaseStream.Position - 64) < BlockSize)
+    bw.Write(this.timerID);
    // The header's own offset is returned.
    return 64;
   }
