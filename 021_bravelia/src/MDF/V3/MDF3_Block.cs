@@ -216,6 +216,7 @@ namespace bravelia.MDF.V3 {
         public string Text { get => _text; set => _text = value; }
 
         public override long writeBlock(BinaryWriter bw, bool isLast = true) {
+            BlockSize = 4 + (string.IsNullOrEmpty(Text) ? 0 : Encoding.Default.GetByteCount(Text)) + 1;
             long linkpos = base.writeBlock(bw);
             if (!string.IsNullOrEmpty(Text)) {
                 bw.Write(Encoding.Default.GetBytes(Text));
@@ -381,7 +382,7 @@ namespace bravelia.MDF.V3 {
             // DIM payload: 2 + 4 + 80 + 32 = 118 bytes. VectorCAN payload: 4 + 4 + 36 + 36 = 80
             // bytes. The size must be set before the header is written, because the header stores
             // it.
-            BlockSize += (ushort)(ExtensionType == ExtensionType.DIM ? 118 : 80);
+            BlockSize = 6 + (ExtensionType == ExtensionType.DIM ? 118 : 80);
             long pos = base.writeBlock(bw);
             // CEBLOCK data    
             bw.Write((ushort)ExtensionType);
@@ -447,7 +448,7 @@ namespace bravelia.MDF.V3 {
 
         public override long writeBlock(BinaryWriter bw, bool isLast = true) {
             // Each dependency adds 12 bytes. For example, 3 dependencies give 8 + 36 = 44 bytes.
-            BlockSize += Dependencies.Count * 3 * 4; // dependencies
+            BlockSize = 8 + Dependencies.Count * 3 * 4; // dependencies
             long pos = base.writeBlock(bw);
             bw.Write(DependencyType);
             // The count is written as a ushort, so it must match the number of entries that
