@@ -102,6 +102,7 @@ namespace bravelia.MDF.V3
             bw.BaseStream.Position += BlockSize;
 
             // write comment
+            commentLink = 0;
             if (!string.IsNullOrEmpty(Comment))
             {
                 commentLink = (UInt32)(new TXBLOCK(Comment)).writeBlock(bw);
