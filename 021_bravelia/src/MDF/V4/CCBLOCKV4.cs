@@ -331,11 +331,15 @@ namespace bravelia.MDF.V4 {
                         subBlocks.Add(new TXBLOCKV4(DefaultText, false).writeBlock(bw, true));
                         break;
                     case ConversionType.TextRange:
-                        TabSize = (ushort)(KeyValuePairs.Count + 1);
-                        // The range table has one slot per entry plus one for the default, at 20
-                        // bytes each.
-                        BlockSize += TabSize * 20;
+                        TabSize = (ushort)(KeyValuePairs.Count * 2);
+                        // The range table has a min and a max double per entry, and one text
+                        // link per entry plus one for the default. For example, 2 entries give
+                        // 80 + 32 + 24 = 136.
+                        BlockSize += TabSize * sizeof(double) + (KeyValuePairs.Count + 1) * sizeof(double);
                         bw.BaseStream.Position = pos + BlockSize;
+                        foreach (string txt in KeyValuePairs.Keys)
+                            subBlocks.Add(new TXBLOCKV4(txt, false).writeBlock(bw, true));
+                        subBlocks.Add(new TXBLOCKV4(DefaultText, false).writeBlock(bw, true));
                         break;
                     default: throw new NotSupportedException(ConversionType.ToString());
                 }
@@ -419,6 +423,14 @@ namespace bravelia.MDF.V4 {
                 case ConversionType.TextTable:
                     foreach (var k in KeyValuePairs.Keys) {
                         bw.Write((double)k);
+                    }
+                    break;
+
+                case ConversionType.TextRange:
+                    foreach (var rv in KeyValuePairs.Values) {
+                        var r = (sRange)rv;
+                        bw.Write((double)r.Min);
+                        bw.Write((double)r.Max);
                     }
                     break;
 
