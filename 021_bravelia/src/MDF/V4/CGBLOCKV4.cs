@@ -210,13 +210,13 @@ namespace bravelia.MDF.V4
 
             // write block data
             base.writeBlock(bw);
-            bw.Write(next);
+            bw.Write(isLast ? 0L : next);
             bw.Write(cnPtr);
             bw.Write(nameRef);
             bw.Write(sourceRef);
             bw.Write(commentPtr);
             bw.Write(commentRef);
-            bw.Write(RecordCount > 0 ? 1ul : RecordID);
+            bw.Write(RecordID);
             bw.Write(RecordCount);
             bw.Write((ushort)Flags);
             bw.Write((ushort)PathSeparator);
