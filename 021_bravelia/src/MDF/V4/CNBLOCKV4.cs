@@ -50,7 +50,7 @@ namespace bravelia.MDF.V4
 
 			// The bit offset is folded into whole bytes plus a remainder below 8. For example,
 			// addOffset 0 and bitOffset 13 become addOffset 1 and bitOffset 5.
-			this.addOffset = (addOffset + bitOffset) / 8;
+			this.addOffset = addOffset + bitOffset / 8;
 			this.bitOffset = (byte)(bitOffset % 8);
 
 			this.Flags = flags;
@@ -722,12 +722,9 @@ namespace bravelia.MDF.V4
 			}
 
 			var next = bw.BaseStream.Position;
-			// The next link points just past this block's children. It is only set when a sibling
-			// follows; otherwise the stored value is kept.
-			if (!isLast)
-			{
-				nextCNBlockAdress = next;
-			}
+			// The next link points just past this block's children when a sibling follows, and is
+			// 0 for the last channel.
+			nextCNBlockAdress = isLast ? 0 : next;
 
 			bw.BaseStream.Position = blockStart;
 			base.writeBlock(bw);
@@ -786,10 +783,17 @@ namespace bravelia.MDF.V4
 			// update limits 
 			if (CCBlock != null)
 			{
-				// With a conversion block present, its limits replace the channel's, even when
+				// With a conversion block present, its limits replace the channel's unless
 				// they are NaN.
-				Min = CCBlock.Min;
-				Max = CCBlock.Max;
+				if (!double.IsNaN(CCBlock.Min))
+				{
+					Min = CCBlock.Min;
+				}
+
+				if (!double.IsNaN(CCBlock.Max))
+				{
+					Max = CCBlock.Max;
+				}
 			}
 
 			// The valid flag is only ever added here, never cleared. A channel read with the flag
