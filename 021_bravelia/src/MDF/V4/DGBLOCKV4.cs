@@ -123,8 +123,8 @@ namespace bravelia.MDF.V4
             }
 
             long continuePos = bw.BaseStream.Position;
-            // The last group keeps whatever next it already has, which is usually 0.
-            if (!isLast) next = continuePos;
+            // The last group has no next group, so its next link is 0.
+            next = isLast ? 0 : continuePos;
             
             // set to first position
             bw.BaseStream.Position = blockStart;
