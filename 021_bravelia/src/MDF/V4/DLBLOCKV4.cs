@@ -61,6 +61,7 @@ namespace bravelia.MDF.V4
         {
             positions = new List<Position>();
             dataBlocks = new List<BLOCKBASEV4>();
+            offsets = new List<long>();
             this.br = br;
             readData(br, out long[] refs);
             nextPos = refs[0];   // position of next DL block
