@@ -88,6 +88,7 @@ namespace bravelia.MDF.V4
             timeQuality = (TimeQualityType)br.ReadByte();
 
             byte tsFlags = br.ReadByte();
+            br.ReadByte(); // reserved
             // Both doubles are always consumed, even when the flag is clear, so the reader stays
             // aligned with the fixed layout.
             if ((tsFlags & (byte)TimestampFlags.StartAngleValid) > 0)
@@ -185,9 +186,10 @@ namespace bravelia.MDF.V4
             // wraps.
             TimeSpan ticksSinceBegining = dateTime.Subtract(MDFHelper.EpochDateTime);
             recordingTime = (ulong)ticksSinceBegining.Ticks * 100; // convert 100 ns ticks to nanoseconds
-            // Only the base offset is taken, so the daylight offset stays 0 while the flags still
-            // claim that both offsets are valid.
+            // The base offset and the daylight offset in effect at dateTime are both taken, as the
+            // flags claim that both offsets are valid.
             timezoneOffset = Convert.ToInt16(TimeZoneInfo.Local.BaseUtcOffset.TotalMinutes);
+            daylightOffset = Convert.ToInt16((TimeZoneInfo.Local.GetUtcOffset(dateTime) - TimeZoneInfo.Local.BaseUtcOffset).TotalMinutes);
             timeFlags = TimeFlagsType.OffsetsValid;
             this.timeQuality = timeQuality;
 
@@ -363,6 +365,8 @@ namespace bravelia.MDF.V4
             if (!double.IsNaN(StartAngle)) tsFlags |= (byte)TimestampFlags.StartAngleValid;
             if (!double.IsNaN(StartDistance)) tsFlags |= (byte)TimestampFlags.StartDistanceValid;
             bw.Write(tsFlags);
+            // reserved
+            bw.Write((byte)0);
             // recording angle in rad
             bw.Write(double.IsNaN(StartAngle) ? 0d : StartAngle); 
             // recording distance in m
