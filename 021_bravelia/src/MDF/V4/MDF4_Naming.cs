@@ -81,9 +81,11 @@ namespace bravelia.MDF.V4 {
     public sealed class SIcomment : BaseNames {
 
         [DefaultValue(null)]
+        [XmlElement(typeof(NamesType))]
         public NamesBase path;//si2:path
 
         [DefaultValue(null)]
+        [XmlElement(typeof(NamesType))]
         public NamesBase bus;//si2:bus
 
         [DefaultValue(null)]
