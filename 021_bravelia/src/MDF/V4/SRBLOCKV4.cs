@@ -33,6 +33,7 @@ namespace bravelia.MDF.V4
         private EventHandler<WriteRawDataEventArgs> onWriteRawData;
         private readonly ulong nrOfRedSamples;
         private readonly double lenOfTimeInt;
+        private readonly byte syncType;
         private readonly SRFlags flags;
 
         /// <summary>
@@ -84,9 +85,10 @@ namespace bravelia.MDF.V4
             readDataContainer(br, out links, 1);
             Debug.Assert(links[1] == EMPTY_LINK);
             // The data section follows the links in fixed order: 8-byte sample count, 8-byte
-            // interval, 1-byte flags.
+            // interval, 1-byte sync type, 1-byte flags.
             nrOfRedSamples = br.ReadUInt64();
             lenOfTimeInt = br.ReadDouble();
+            syncType = br.ReadByte();
             flags = (SRFlags)br.ReadByte();
         }
 
@@ -138,9 +140,8 @@ namespace bravelia.MDF.V4
             }
             long posPostRawData = bw.BaseStream.Position; // position after the raw data
             // When more blocks follow, the next block starts right after this block's raw data, so
-            // the next link is set to that position.
-            if (!isLast)
-                next = posPostRawData; // set data continues before block to write it as link
+            // the next link is set to that position; the last block links to nothing.
+            next = isLast ? 0 : posPostRawData; // set data continues before block to write it as link
             // Jump back to fill in the reserved header, then return to the end so the caller keeps
             // writing after the raw data.
             bw.BaseStream.Position = pos;
@@ -149,6 +150,7 @@ namespace bravelia.MDF.V4
             bw.Write(posLinksRaw);
             bw.Write(NrOfRedSamples);
             bw.Write(LenOfTimeInt);
+            bw.Write(syncType);
             bw.Write((byte)Flags);
             bw.BaseStream.Position = posPostRawData;
             // The returned start position is what a parent block uses as its link to this block.
