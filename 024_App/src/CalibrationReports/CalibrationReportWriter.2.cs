@@ -458,6 +458,7 @@ namespace CalibrationReports
                         {
                             if (exportValues)
                             {
+                                line = Microsoft.VisualBasic.Strings.Left(label + new string('_', labelWidth), labelWidth) + separatorText + " ";
                                 // Fills rawBytes from the object's value, then scales only
                                 // rawBytes[0] using QBit as the bit length.
                                 Calibrations[deviceIndex].Leggi_1_valore_per_oggetto(ReadSource.Device, deviceIndex, ref Calibrations[deviceIndex].OGGETTI_ARRAY[objectIndex], ref rawBytes, Calibrations[deviceIndex].Base.Devicename, Calibrations[deviceIndex].Base.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), readFromDevice);
