@@ -353,7 +353,7 @@ namespace ElneTix
 
                 uint cnpntr = cnptr;
                 int channelsequenznumber = 0;
-                do{
+                while (cnpntr > 0){
                     // The cast to int cannot overflow because recordcount was checked against
                     // int.MaxValue above. Each channel gets one array slot per record.
                     CNBLOCK3 cn = new CNBLOCK3((int)recordcount);
@@ -370,7 +370,7 @@ namespace ElneTix
                     cnblocks.Add(cn);
                     cnpntr = cn.LinkToNextChannelBlock;
                     channelsequenznumber++;
-                } while (cnpntr > 0);
+                }
 
                 br.BaseStream.Position = startposition;
             } catch(Exception e) {
@@ -708,8 +708,8 @@ namespace ElneTix
                     case 10:
                     case 13:
                     case 14:
-                        // The signed path returns a value only for byte-aligned fields of 8, 16,
-                        // 32 or 64 bits. Any other width or start bit yields 0 before conversion.
+                        // The signed path sign-extends the extracted field to a long before
+                        // conversion.
                         if (!hasnegativevalues) {
                             ulong integervalue = UnsignedBitExtracted(intelizedbuffer, NumberOfBits, bitmap.startbyte, bitmap.intelstartbit);
                             value = cc.ConvertFromRawToDouble(integervalue);
@@ -805,12 +805,12 @@ namespace ElneTix
                     return BitConverter.ToInt16(buffer, 0);
                 else if (bitcount == 8)
                     return Array.ConvertAll(buffer, b => (sbyte)b)[0];
-                else {
-                    return 0;
-                }
-            } else {
-                return 0;
             }
+            if (bitcount > 0 && bitcount < 64) {
+                int shift = 64 - bitcount;
+                return unchecked((long)(UnsignedBitExtracted(buffer, bitcount, startbyteposition, startbitposition) << shift)) >> shift;
+            }
+            return 0;
         }
 
 
