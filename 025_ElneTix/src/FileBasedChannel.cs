@@ -43,8 +43,12 @@ namespace ElneTix
         /// <param name="_myFile"></param>
         public void SetFileName(string _myFile)
         {
-            // Only the name is replaced; the old file is left on disk and the next SetValues
-            // creates the new one.
+            // A non-persistent channel removes its old file first; otherwise only the name is
+            // replaced and the old file is left on disk. The next SetValues creates the new one.
+            if (!persistent && _myFile != fileName)
+            {
+                Clean();
+            }
             fileName = _myFile;
         }
 
@@ -144,8 +148,9 @@ namespace ElneTix
             try
             {
                 //Create backup file.
-                BinaryWriter binaryWriter =
-                    new BinaryWriter(new FileStream(fileName, FileMode.Create, FileAccess.ReadWrite));
+                using (BinaryWriter binaryWriter =
+                    new BinaryWriter(new FileStream(fileName, FileMode.Create, FileAccess.ReadWrite)))
+                {
 
                 //Move to begin within file.
                 binaryWriter.Seek(0, SeekOrigin.Begin);
@@ -164,6 +169,7 @@ namespace ElneTix
 
                 //Close backup file.
                 binaryWriter.Close();
+                }
 
                 //Store item count.
                 itemCount = Values.Length;
@@ -210,8 +216,9 @@ namespace ElneTix
                 doubleValuesSourceBinaryWriter.Seek(0, SeekOrigin.Begin);
 
                 //Create backup file.
-                var ioDestinationBinaryWriter =
-                    new BinaryWriter(new FileStream(fileName, FileMode.Create, FileAccess.ReadWrite));
+                using (var ioDestinationBinaryWriter =
+                    new BinaryWriter(new FileStream(fileName, FileMode.Create, FileAccess.ReadWrite)))
+                {
 
                 //Move to begin within backup file.
                 ioDestinationBinaryWriter.Seek(0, SeekOrigin.Begin);
@@ -242,6 +249,7 @@ namespace ElneTix
 
                 //Close backup file.
                 ioDestinationBinaryWriter.Close();
+                }
 
                 //Store item count.
                 itemCount = Convert.ToInt32(ihrnSourceLength/8.0);
@@ -267,8 +275,9 @@ namespace ElneTix
             try
             {
                 //Open backup file.
-                BinaryReader binaryReader =
-                    new BinaryReader(new FileStream(fileName, FileMode.Open, FileAccess.Read));
+                using (BinaryReader binaryReader =
+                    new BinaryReader(new FileStream(fileName, FileMode.Open, FileAccess.Read)))
+                {
 
                 //Move to begin within file.
                 binaryReader.BaseStream.Seek(0, SeekOrigin.Begin);
@@ -291,6 +300,7 @@ namespace ElneTix
 
                 //Copy bytes to values array.
                 Buffer.BlockCopy(buffer, 0, Values, 0, buffer.Length);
+                }
                 return true;
             }
             catch (Exception exc)
