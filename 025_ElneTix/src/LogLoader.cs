@@ -39,9 +39,9 @@ namespace ElneTix
         {
             errorCode = 0;
             errorString = "";
-            // The caller's list is taken in first, so the clear below frees its sessions before
-            // anything new is loaded.
-            Sessioni_Apertura = Sessioni_Apertura_inout;
+            // A fresh list is used while loading, so the caller's sessions stay untouched until
+            // loading succeeds.
+            Sessioni_Apertura = new List<SessionClass>();
 
             //Puliamo le strutture dati
             EliminaSessioniEPartiCollegate();
@@ -206,7 +206,10 @@ namespace ElneTix
 
             bool ret = LoadGenericDataFile(ownerform, ProgressBarX1, interactionflag, filename, out errorCode, out errorString);
             if (ret)
+            {
+                SessionAndPartStaticClass.ClearSessions(Sessioni_Apertura_inout);
                 Sessioni_Apertura_inout = Sessioni_Apertura;
+            }
             return ret;
         }
 
