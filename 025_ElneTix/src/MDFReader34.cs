@@ -179,7 +179,7 @@ namespace ElneTix
 
                 // An unfinalized marker only sets the error. Reading goes on, and the return value
                 // is false.
-                if (_mdfIdentifier == "UnFinMF␣")
+                if (_mdfIdentifier.TrimEnd() == "UnFinMF")
                 {
                     _error = MDFReadError.mdfIsUnfinalized;
                 }
