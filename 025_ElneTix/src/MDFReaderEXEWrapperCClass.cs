@@ -321,11 +321,17 @@ namespace ElneTix
                         List<ICNBLOCK> channels = new List<ICNBLOCK>(mdf.OpenChannels);
                         IntPtr[] values = new IntPtr[mdf.OpenChannels.Count];
                         uint[] numrecords = new uint[mdf.OpenChannels.Count];
+                        // Maps the position in the library's channel list to the dense slot used
+                        // in ChannelsYValues, TimeChannels and the table, so all three stay
+                        // aligned by the same index.
+                        Dictionary<int, int> map = new Dictionary<int, int>();
+                        try
+                        {
                         for (int i = 0; i < numrecords.Length; ++i)
                         {
-                            // The early returns here and after getData leave any buffers already
-                            // allocated unreleased, since the free loop further down is only
-                            // reached on success.
+                            // The early returns here and after getData still release any buffers
+                            // already allocated, since the free loop further down runs in a
+                            // finally block.
                             if (!mdf.getRawData(0, duration, channels[i], out IList<RawDataRecord> data, out DataLimits rawLimits))
                             {
                                 errorCode = MDFReaderEXEWrapperCClass.JNMDFReadError.dataReading;
@@ -343,16 +349,14 @@ namespace ElneTix
                             errorCode = MDFReaderEXEWrapperCClass.JNMDFReadError.dataReading;
                             return false;
                         }
+                        if (duration == Double.MaxValue)
+                            duration = 0.0;
 
 
                         // Starts at -1 so the first accepted channel maps to slot 0; the arrays
                         // are then sized numberOfValidChannels + 1, which is zero when nothing
                         // qualifies.
                         int numberOfValidChannels = -1;
-                        // Maps the position in the library's channel list to the dense slot used
-                        // in ChannelsYValues, TimeChannels and the table, so all three stay
-                        // aligned by the same index.
-                        Dictionary<int, int> map = new Dictionary<int, int>();
                         for (int i = 0; i < channels.Count; ++i)
                         {
                             ChannelType channelType = channels[i].ChannelType;
@@ -398,9 +402,13 @@ namespace ElneTix
                             }
                         }
 
+                        }
+                        finally
+                        {
                         foreach (var ptr in values)
                         {
                             Marshal.FreeHGlobal(ptr);
+                        }
                         }
 
                         ChannelsDataTable.Rows.Clear();
@@ -448,6 +456,10 @@ namespace ElneTix
                                 }
                                 else
                                 {
+                                    // These blank values are set before the XML comment parse, so
+                                    // a description found there replaces the empty IDSymbolBase64.
+                                    dr["DeviceName"] = "";
+                                    dr["IDSymbolBase64"] = "";
 
                                     string mdfComment = ((bravelia.MDF.V4.CNBLOCKV4)channel).Comment.Trim();
                                     if ((mdfComment != "") && (mdfComment.StartsWith("<")))
@@ -482,11 +494,6 @@ namespace ElneTix
                                         }
                                     }
 
-                                    // These blank values overwrite whatever the XML comment parse
-                                    // just put into IDSymbolBase64, so for version 4 files the
-                                    // column always ends up empty.
-                                    dr["DeviceName"] = "";
-                                    dr["IDSymbolBase64"] = "";
                                 }
                                 dr["Unit"] = channel.Unit;
                                 dr["Formula"] = "";
@@ -621,6 +628,8 @@ namespace ElneTix
             catch(Exception e)
             {
                 CommonModuleAC.SuperDebugPrint(e.Message);
+                errorCode = MDFReaderEXEWrapperCClass.JNMDFReadError.generalReadError;
+                errorString = GetErrorString(errorCode);
                 returnVal = false;
             }
             return returnVal;
