@@ -273,6 +273,10 @@ namespace ZentaRio
         {
             get
             {
+                if (this.LineTypeValue.SelectedIndex < 0)
+                {
+                    return "";
+                }
                 return this.LineTypeValue.Items[this.LineTypeValue.SelectedIndex].ToString();
 
             }
