@@ -154,8 +154,8 @@ namespace ZentaRio
         /// <summary>
         /// Resamples every managed, visible Main channel that is slower than the fastest one onto
         /// that channel's timestamps by linear interpolation. It returns false without resampling
-        /// when no reference exists. SuperPreSeriesChange has already run at that point and its
-        /// matching SuperPostSeriesChange does not.
+        /// when no reference exists. SuperPreSeriesChange has already run at that point, so its
+        /// matching SuperPostSeriesChange runs before returning.
         /// </summary>
         public bool ConvertToMaximumFrequency()
         {
@@ -184,12 +184,14 @@ namespace ZentaRio
             }
             if (MaximumSamplingRate == 0)
             {
+                SuperPostSeriesChange();
                 return false;
             }
             double[] V_RefXValues = GetXValuesFromGUID(mainChart, RefFactoryName);
             int NpointsRefValues = V_RefXValues.Length;
             if (NpointsRefValues == 0)
             {
+                SuperPostSeriesChange();
                 return false;
             }
             // Line types 1-3 are reset to 0 and 5-7 to 4 before resampling. This applies to every
@@ -214,9 +216,10 @@ namespace ZentaRio
                 }
             }
 
-            try
+            bool allResampled = true;
+            foreach (var Key in Keys.Keys)
             {
-                foreach (var Key in Keys.Keys)
+                try
                 {
                     if (SeriesData.GetManaged(Key))
                     {
@@ -294,10 +297,11 @@ namespace ZentaRio
                         }
                     }
                 }
-            }
-            catch (Exception ex)
-            {
-                CommonModuleAC.SuperDebugPrint(ex.Message);
+                catch (Exception ex)
+                {
+                    CommonModuleAC.SuperDebugPrint(ex.Message);
+                    allResampled = false;
+                }
             }
 
             RecalcActiveChannelCount();
@@ -311,7 +315,7 @@ namespace ZentaRio
             // Cursor values are emptied because the old values no longer match the resampled
             // points.
             System.Array.Resize<double>(ref cursorValues, 0);
-            return true;
+            return allResampled;
         }
 
         /// <summary>
@@ -366,6 +370,7 @@ namespace ZentaRio
             oSeriesManager.AcceptedChangesEvent += OnAcceptedChanges;
             oSeriesManager.DiscardedChangesEvent += OnDiscardedChanges;
             oSeriesManager.ShowDialog(this);
+            oSeriesManager.Dispose();
             RaiseSeriesChanged();
         }
 
@@ -633,7 +638,7 @@ namespace ZentaRio
         /// <summary>
         /// Merges the layout in BufferDS into the XML file at Opath and updates dataSources at
         /// m_CurrentIndex. It returns true when anything was written or renamed, and false for an
-        /// empty BufferDS.
+        /// empty BufferDS or a failed write.
         /// </summary>
         private bool MergeTemplateFile(DataSet BufferDS, string Opath, int m_CurrentIndex)
         {
@@ -707,9 +712,10 @@ namespace ZentaRio
                             newChannel = false;
                         }
                         // Rows with the same name, display name and device are updated even when
-                        // their symbols differ. A differing symbol still adds a new row.
+                        // their symbols differ, and no new row is added for them.
                         if (name2 == name && displayName2 == displayName && deviceName2 == deviceName)
                         {
+                            newChannel = false;
                             foreach (DataColumn col in BufferDS.Tables[0].Columns)
                             {
                                 if (backup.Tables[0].Columns.Contains(col.ColumnName) && row2[col.ColumnName].ToString() != row[col.ColumnName].ToString())
@@ -750,6 +756,7 @@ namespace ZentaRio
                     }
                     catch
                     {
+                        Flag = false;
                     }
                 }
             }
@@ -766,6 +773,7 @@ namespace ZentaRio
                 }
                 catch
                 {
+                    Flag = false;
                 }
             }
 
