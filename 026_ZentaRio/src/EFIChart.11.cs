@@ -226,11 +226,17 @@ namespace ZentaRio
 
                     BeginPrimaryChartUpdate();
                     BeginSecondaryChartUpdate();
-                    LoadChannelSettings(_Catalog);
-                    SetSeriesSegment();
-                    UpdateSeriesDataGrid(_SilentMode);
-                    EndPrimaryChartUpdate();
-                    EndSecondaryChartUpdate();
+                    try
+                    {
+                        LoadChannelSettings(_Catalog);
+                        SetSeriesSegment();
+                        UpdateSeriesDataGrid(_SilentMode);
+                    }
+                    finally
+                    {
+                        EndPrimaryChartUpdate();
+                        EndSecondaryChartUpdate();
+                    }
 
                     // Visibility is regenerated outside the update block, before the constant
                     // lines are updated in a new block.
@@ -242,6 +248,13 @@ namespace ZentaRio
                     EndPrimaryChartUpdate();
                     EndSecondaryChartUpdate();
 
+                }
+                catch (Exception ex)
+                {
+                    CommonModuleAC.SuperDebugPrint(ex.Message);
+                }
+                finally
+                {
                     // ri-abilito gli eventi dei cursori
                     SetSecondaryCursor0PositionEnabled(true);
                     SetSecondaryCursor0MouseClickEnabled(true);
@@ -253,10 +266,6 @@ namespace ZentaRio
                     SetPrimaryCursor1PositionEnabled(true);
                     SetPrimaryCursor1MouseDownEnabled(true);
                     SetPrimaryCursor1MouseUpEnabled(true);
-                }
-                catch (Exception ex)
-                {
-                    CommonModuleAC.SuperDebugPrint(ex.Message);
                 }
             }
 
@@ -270,7 +279,7 @@ namespace ZentaRio
         private void SaveLayoutCatalog()
         {
             string _SessioneFile = "";
-            if (ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("CommonLayout", false.ToString()).settingValue == true.ToString())
+            if (ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj.GetGeneralSetting("CommonLayout", false.ToString()).settingValue == true.ToString() || ChartName[0] == "")
             {
                 _SessioneFile = CalneZa.EvneZa.Directory_Common_ECT() + "\\DefaultLayoutCatalog" + catalogFileExtension;
             }
@@ -364,8 +373,8 @@ namespace ZentaRio
             // aligned. Slot 0 remains.
             while (TemplateComboBox.Items.Count > 1)
             {
-                TemplateComboBox.Items.RemoveAt(TemplateComboBox.Items.Count - 1);
                 dataSources.RemoveAt(TemplateComboBox.Items.Count - 1);
+                TemplateComboBox.Items.RemoveAt(TemplateComboBox.Items.Count - 1);
             }
 
             InitializeLayouts(HideGridDuringUpdate);
@@ -743,8 +752,10 @@ namespace ZentaRio
 
             var TwoDClassObj = new ECTChartLibrary.TwoDClass(LanguageAndUIStaticClass.GetSelectedLanguage(), LanguageAndUIStaticClass.GetLinguaSel(), LanguageAndUIStaticClass.GetApplicationMenu(), LanguageAndUIStaticClass.GetCommonMenu());
             int channelCount = _ExtractedChannelsByLayout.Channels.Rows.Count;
-            // The record count is read from the first channel row, which assumes FillExportParts
-            // added at least one. With no visible managed FileA series, Rows[0] does not exist.
+            if (channelCount == 0)
+                return;
+            // The record count is read from the first channel row; with no visible managed FileA
+            // series there is none and nothing is exported.
             int recordCount = Convert.ToInt32(_ExtractedChannelsByLayout.Channels.Rows[0]["DataRecordCount"]);
             var matrix = new double[channelCount, recordCount];
             for (int i = 0, loopTo = channelCount - 1; i <= loopTo; i++)
@@ -873,9 +884,11 @@ namespace ZentaRio
             // trovo il tempo massimo e minimo delle X comuni
             // e tutti i punti X
             ComputeSamplingRates(selectedTimes, ref min, ref max, ref numberOfTimePoints, ref minimumSamplingRate, ref maximumSamplingRate);
+            if (min < 0)
+                return;
             // Duration spans only the samples of the first FileA series that fall inside the
             // visible X range, so the export covers the current view and not the whole log. If no
-            // sample is in view, min and max stay -1 and this index fails.
+            // sample is in view, min and max stay -1 and nothing is filled.
             double duration = selectedTimes[max] - selectedTimes[min];
             // The average rate is intervals over time, so N samples give N-1 gaps. For example,
             // 101 points over 2 s give 50 Hz.
@@ -973,9 +986,8 @@ namespace ZentaRio
                 // For example, 2.5 s adds 25,000,000 ticks to the part start.
                 Contenitore.DataInizioParte = new DateTime((long)(selectedTimes[min] * 1e+07 + PartStartDate[0].Ticks));
                 Contenitore.UTCTimeOffsetInMinutes = mainLogPart.UTCTimeOffsetInMinutes;
-                // The end date is counted from the part start plus the view duration, not from the
-                // first visible sample.
-                Contenitore.DataFineParte = new DateTime((long)(PartStartDate[0].Ticks + duration * 1e+07));
+                // The end date is counted from the first visible sample plus the view duration.
+                Contenitore.DataFineParte = new DateTime((long)(selectedTimes[min] * 1e+07 + PartStartDate[0].Ticks + duration * 1e+07));
             }
 
             Contenitore.AverageSamplingRate = averageSamplingRate;
