@@ -111,8 +111,9 @@ namespace ZentaRio {
         /// order. An existing file is overwritten. Any exception during writing returns No.
         /// </summary>
         private MsgBoxResult GeneraEBL(string targetfile, List<SessionClass> LogSession) {
+            BinaryWriter swf = null;
             try {
-                BinaryWriter swf = new BinaryWriter(new FileStream(targetfile, FileMode.Create, FileAccess.ReadWrite));
+                swf = new BinaryWriter(new FileStream(targetfile, FileMode.Create, FileAccess.ReadWrite));
                 int EBLversion = 2;
                 swf.Write(EBLversion);
                 swf.Write(LogSession.Count);
@@ -123,6 +124,7 @@ namespace ZentaRio {
                 return MsgBoxResult.Ok;
             }
             catch {
+                try { swf?.Close(); } catch { }
                 return MsgBoxResult.No;
             }
         }
