@@ -46,6 +46,7 @@ namespace ZentaRio
                 ssf.AcceptedChangesEvent += OnAcceptedChanges;
                 ssf.DiscardedChangesEvent += OnDiscardedChanges;
                 ssf.ShowDialog(this);
+                ssf.Dispose();
 
                 // Raised after the modal dialog closes, whether changes were accepted or
                 // discarded.
@@ -245,6 +246,10 @@ namespace ZentaRio
                 // the same position.
                 TemplateComboBox.Items.RemoveAt(suspectedindex);
                 dataSources.RemoveAt(suspectedindex);
+                if (selectedChannelIndex > suspectedindex)
+                {
+                    selectedChannelIndex--;
+                }
                 // Any exception in these steps is swallowed, and the catalog may then not be
                 // rewritten.
                 SaveLayoutCatalog();
@@ -880,11 +885,12 @@ namespace ZentaRio
             {
                 try
                 {
-                    // Delete failures are swallowed, and the file may then remain.
+                    // Delete failures are reported, and the file may then remain.
                     File.Delete(channelHistoryFilePath);
                 }
-                catch
+                catch (Exception ex)
                 {
+                    MessageBox.Show(ex.Message);
                 }
             }
         }
