@@ -157,11 +157,12 @@ namespace ZentaRio
                         {
                             paths = File.ReadAllLines(filename);
                         }
-                        catch
+                        catch (Exception ex)
                         {
-                            // If the catalog can't be read, the rest of the import stops here.
-                            // That skips the remaining files and the SaveLayoutCatalog call below.
-                            return;
+                            // If the catalog can't be read, the error is shown and the import
+                            // goes on with the remaining files.
+                            MessageBox.Show(ex.Message);
+                            continue;
                         }
                         for (int ii = 0; ii < paths.Length; ii++)
                         {
