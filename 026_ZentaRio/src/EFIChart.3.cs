@@ -66,9 +66,9 @@ private void ZoomAt(double newXAxisCenteredValue, int direction)
 		double zScale = (mainChart.ViewXY.XAxes[0].Maximum - mainChart.ViewXY.XAxes[0].Minimum) * zFactor;
 		double zMin = newXAxisCenteredValue - zScale/2;
 		double zMax = newXAxisCenteredValue + zScale/2;
-		// If the widened range matches the whole data extent within the time tolerance, the full
+		// If the widened range reaches or covers the whole data extent within the time tolerance, the full
 		// view is restored instead of keeping a computed range.
-		if (ProjectLibrary.DoubleAreEqual(zMin, start, TimeAndFrequencyStaticClass.GetTolleranzaTempi()) && ProjectLibrary.DoubleAreEqual(zMax, end, TimeAndFrequencyStaticClass.GetTolleranzaTempi()))
+		if ((zMin <= start || ProjectLibrary.DoubleAreEqual(zMin, start, TimeAndFrequencyStaticClass.GetTolleranzaTempi())) && (zMax >= end || ProjectLibrary.DoubleAreEqual(zMax, end, TimeAndFrequencyStaticClass.GetTolleranzaTempi())))
 		{
 			ResetFullView(ChartCount == 2);
 		}
