@@ -50,8 +50,10 @@ namespace ZentaRio
                     this.OffsettaGrafico(num, CommonEnums.SIDE.FRONT);
                 }
             }
-            catch (Exception)
+            catch (Exception ex1)
             {
+                CommonModuleAC.SuperDebugPrint(ex1.Message);
+                num = 0.0;
             }
             // The full-view range is rebuilt from the shifted per-side limits before the cursors
             // move, so the cursors are placed against the new axis range.
