@@ -339,7 +339,7 @@ namespace ZentaRio
         /// </summary>
         private void PickSeriesColor(int rowIndex, int columnIndex)
         {
-            if (columnIndex == this.seriesGrid.Columns["ColorC"].Index)
+            if (rowIndex >= 0 && columnIndex == this.seriesGrid.Columns["ColorC"].Index)
             {
                 string gUID = Convert.ToString(this.seriesGrid.Rows[rowIndex].Cells["GUIDC"].Value);
                 Color color = SeriesData.GetColor(gUID);
@@ -364,6 +364,7 @@ namespace ZentaRio
                         this.seriesGrid.Rows[rowIndex].Cells["ColorC"].Style.BackColor = AdjustColorForBackground(color);
                     }
                 }
+                colorDialog.Dispose();
             }
             BeginPrimaryChartUpdate();
             RefreshCursorValues(-1);
