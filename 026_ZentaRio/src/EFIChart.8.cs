@@ -72,28 +72,9 @@ namespace ZentaRio
             foreach (string MyGUIDString in SeriesData.GetACopyOfPrivateDictionary().Keys)
             {
                 int myY1AxisIndex = GetAssignedYAxisIndex(mainChart, MyGUIDString);
-                mainChart.ViewXY.YAxes[myY1AxisIndex].SegmentIndex = Convert.ToInt32(SeriesData.GetSegment(MyGUIDString));
-            }
-
-            // One divider per gap between segments: the loop stops before the last segment, so N
-            // segments get at most N-1 lines, and a segment with no Y axis gets none because the
-            // line needs one of its axes.
-            for (int i = 0; i < mainChart.ViewXY.AxisLayout.Segments.Count - 1; i++)
-            {
-                if (mainChart.ViewXY.GetYAxesInSegment(i).Count > 0)
+                if (myY1AxisIndex >= 0)
                 {
-                    var myConstantLine = new ConstantLine(mainChart.ViewXY, mainChart.ViewXY.XAxes[0], mainChart.ViewXY.GetYAxesInSegment(i)[0]);
-                    myConstantLine.MouseUp += OnConstantLineDragged;
-                    // The tag holds the segment index above the divider, for use by the drag
-                    // handler.
-                    myConstantLine.Tag = i;
-                    myConstantLine.LineStyle.Color = Color.FromArgb(100, 100, 100, 100);
-                    myConstantLine.LineStyle.Width = 5f;
-                    // Kept out of auto-fit and the legend so the divider never changes the Y range
-                    // or shows up as a channel.
-                    myConstantLine.IncludeInAutoFit = false;
-                    myConstantLine.ShowInLegendBox = false;
-                    mainChart.ViewXY.ConstantLines.Add(myConstantLine);
+                    mainChart.ViewXY.YAxes[myY1AxisIndex].SegmentIndex = Convert.ToInt32(SeriesData.GetSegment(MyGUIDString));
                 }
             }
 
@@ -115,6 +96,28 @@ namespace ZentaRio
                     //Assi non utilizzati
                     myYAxis.SegmentIndex = 0;
                     myYAxis.Visible = false;
+                }
+            }
+
+            // One divider per gap between segments: the loop stops before the last segment, so N
+            // segments get at most N-1 lines, and a segment with no Y axis gets none because the
+            // line needs one of its axes.
+            for (int i = 0; i < mainChart.ViewXY.AxisLayout.Segments.Count - 1; i++)
+            {
+                if (mainChart.ViewXY.GetYAxesInSegment(i).Count > 0)
+                {
+                    var myConstantLine = new ConstantLine(mainChart.ViewXY, mainChart.ViewXY.XAxes[0], mainChart.ViewXY.GetYAxesInSegment(i)[0]);
+                    myConstantLine.MouseUp += OnConstantLineDragged;
+                    // The tag holds the segment index above the divider, for use by the drag
+                    // handler.
+                    myConstantLine.Tag = i;
+                    myConstantLine.LineStyle.Color = Color.FromArgb(100, 100, 100, 100);
+                    myConstantLine.LineStyle.Width = 5f;
+                    // Kept out of auto-fit and the legend so the divider never changes the Y range
+                    // or shows up as a channel.
+                    myConstantLine.IncludeInAutoFit = false;
+                    myConstantLine.ShowInLegendBox = false;
+                    mainChart.ViewXY.ConstantLines.Add(myConstantLine);
                 }
             }
 
