@@ -395,7 +395,7 @@ namespace ZentaRio {
                     // Rounds the period 1000 / rate to a whole number and rebuilds the rate from
                     // it. Example: 300 gives 1000/300 = 3.33, rounded to 3, so the new rate is
                     // 1000/3 = 333.33. Convert.ToInt32 rounds halves to even.
-                    int tempVariable = System.Convert.ToInt32(1000d / currentSamplingRate);
+                    int tempVariable = Math.Max(1, System.Convert.ToInt32(1000d / currentSamplingRate));
                     NewSamplingRate = 1000d / (double)tempVariable;
                 }
             }
@@ -508,6 +508,9 @@ namespace ZentaRio {
                 double yTemp = 0;
                 double xTemp = 0;
 
+                while (I + 1 < YValues.GetArrayLength() && DecimatedYValuesArray[II_S] - toleranceHalfStepTime > YValuesArray[I] + 0.00001) {
+                    I++;
+                }
                 // come prima cosa controllo se il punto successivo di Y possa diventare un punto da considerare già presente in quelli da restituire
                 if (YValuesArray[I] < DecimatedYValuesArray[II_S] + toleranceHalfStepTime && DecimatedYValuesArray[II_S] - toleranceHalfStepTime <= YValuesArray[I] + 0.00001) {
                     for (int iCanali = 0; iCanali < OldYValues.Count; iCanali++) {
