@@ -661,8 +661,10 @@ namespace ZentaRio
 		/// </summary>
 		private void OnSettingsClicked(object sender, EventArgs e)
 		{
-			ConfigurationForm configurationForm = new ConfigurationForm(this.seriesGrid, ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj);
-			configurationForm.ShowDialog(this);
+			using (ConfigurationForm configurationForm = new ConfigurationForm(this.seriesGrid, ElneTix.SettingsStaticClass.ApplicationLevelSettingsObj))
+			{
+				configurationForm.ShowDialog(this);
+			}
 			this.ApplyGraphicalModes();
 		}
 	}
