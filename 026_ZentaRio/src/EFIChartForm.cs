@@ -223,10 +223,11 @@ namespace ZentaRio
                 if (((DataGridView)sender).Columns[e.ColumnIndex] is DataGridViewTextBoxColumn)
                 {
                     Brush textBrush = new SolidBrush(((DataGridView)sender).DefaultCellStyle.ForeColor);
-                    if (((DataGridView)sender).Rows[e.RowIndex].Selected) { textBrush = new SolidBrush(((DataGridView)sender).DefaultCellStyle.SelectionForeColor); }
+                    if (((DataGridView)sender).Rows[e.RowIndex].Selected) { textBrush.Dispose(); textBrush = new SolidBrush(((DataGridView)sender).DefaultCellStyle.SelectionForeColor); }
 
                     e.PaintBackground(e.ClipBounds, true);
                     e.Graphics.DrawString(Convert.ToString(e.FormattedValue), e.CellStyle.Font, textBrush, e.CellBounds.X, e.CellBounds.Y, StringFormat.GenericDefault);
+                    textBrush.Dispose();
                     // Handled stops the grid from drawing the text a second time.
                     e.Handled = true;
                 }
