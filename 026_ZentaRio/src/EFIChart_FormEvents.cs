@@ -464,6 +464,7 @@ namespace ZentaRio
 				SettingsStaticClass.ApplicationLevelSettingsObj.SetGeneralSetting("PictureDirectory", new CalneZa.JalroTec(System.IO.Path.GetDirectoryName(newPath)));
 				this.mainChart.SaveToFile(newPath);
 			}
+			dialog_Esporta_Immagini.Dispose();
 		}
 
 		public void SaveImageToStream(ref System.IO.MemoryStream stream, int Width, int Height)
