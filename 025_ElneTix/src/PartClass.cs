@@ -703,7 +703,8 @@ namespace ElneTix
 
 
             //E i MemoryBasedArray lo stesso
-            copy.CoordinatePuntiCanale = (MemoryBasedChannel[])(CoordinatePuntiCanale.Clone());
+            copy.CoordinatePuntiCanale = Array.ConvertAll(CoordinatePuntiCanale, c => c == null ? null : (MemoryBasedChannel)c.Clone());
+            copy.CanaleTempi = Array.ConvertAll(CanaleTempi, c => c == null ? null : (MemoryBasedChannel)c.Clone());
 
             return copy;
         }
@@ -1955,6 +1956,7 @@ namespace ElneTix
                     break;
                 }
 
+                selector.Dispose();
                 return result; //L'utente ha cliccato su annulla, uscire
 
             }
@@ -2238,7 +2240,7 @@ namespace ElneTix
                                 if (column != timeColumnIndex)
                                 {
                                     int channel = column;
-                                    if (column > timeColumnIndex)
+                                    if (timeColumnIndex != -1 && column > timeColumnIndex)
                                     {
                                         channel = channel - 1;
                                     }
@@ -3006,6 +3008,7 @@ namespace ElneTix
         {
             //Aggiunge un separatore finale per chiudere l'ultima parte
             contenuto += separatore.ToString();
+            for (int k = 0; k < Stringarray.Length; k++) { Stringarray[k] = ""; }
             int parte = -1;
             int inizio = 0;
             for (int i = 0; i < contenuto.Length; i++)
