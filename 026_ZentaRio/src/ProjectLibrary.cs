@@ -51,10 +51,10 @@ public static class ProjectLibrary
 	public static int ActualTop(Form frm)
 	{
 		// This is half the horizontal frame, taken as the border width. For example, Width 816
-		// with client width 800 gives 8. Then Height 639 with client height 600 gives 639 - (600 -
-		// 16) = 55.
+		// with client width 800 gives 8. Then Height 639 with client height 600 gives 639 - 600 -
+		// 16 = 23.
 		int num = (frm.Width - frm.ClientSize.Width) / 2;
-		return frm.Height - (frm.ClientSize.Height - 2 * num);
+		return frm.Height - frm.ClientSize.Height - 2 * num;
 	}
 
 	public static string DesNormalizzaNomeC(string Nome)
