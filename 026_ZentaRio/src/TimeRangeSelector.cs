@@ -116,7 +116,7 @@ namespace ZentaRio
             PreviewChart.Parent = tableLayoutPanelChart;
             // Row 0 of this panel holds the "select full range" button, so the chart goes in the
             // fill row below it.
-            tableLayoutPanelChart.SetCellPosition(PreviewChart, new TableLayoutPanelCellPosition(1, 1));
+            tableLayoutPanelChart.SetCellPosition(PreviewChart, new TableLayoutPanelCellPosition(0, 1));
             PreviewChart.Dock = DockStyle.Fill;
             PreviewChart.Name = "PreviewChart";
             PreviewChart.Title.Text = "";
@@ -586,8 +586,10 @@ namespace ZentaRio
                         sourceSeries.Points = seriesPoints;
                         this.PreviewChart.ViewXY.PointLineSeries.Add(sourceSeries);
                     }
-                    catch
+                    catch (Exception ex)
                     {
+                        this.PreviewChart.ViewXY.YAxes.Remove(axisY);
+                        MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
                     }
                 }
             }
