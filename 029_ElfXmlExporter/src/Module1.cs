@@ -128,7 +128,7 @@ internal static class Program
                         ds.WriteXml(rowSw, System.Data.XmlWriteMode.WriteSchema);
                         string sofar2 = rowSw.ToString();
                         byte[] arr2 = Encoding.GetEncoding(1252).GetBytes(sofar2);
-                        if (arr2.Length > headersize)
+                        if (arr2.Length > headersize - 4)
                         {
                             resultCode = TALDARIO.ELF.Consts.DWARF_ANALYSIS_RESULTCODE.HeaderTooLarge;
                         }
@@ -200,7 +200,7 @@ internal static class Program
                                     }
                                     byte[] arr22 = memoryStream.ToArray();
 
-                                    if (arr22.Length > maxsize - headersize)
+                                    if (arr22.Length > maxsize - headersize - 4)
                                     {
                                         resultCode = TALDARIO.ELF.Consts.DWARF_ANALYSIS_RESULTCODE.BodyTooLarge;
                                     }
