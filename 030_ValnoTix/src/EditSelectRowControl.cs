@@ -46,6 +46,7 @@ namespace ValnoTix
       valueInErrorColor = Color.Red;
       defaultControlBackground = System.Drawing.SystemColors.Control;
       myToolTipForVariableName = new ToolTip();
+      Disposed += (s, e) => myToolTipForVariableName.Dispose();
       sourceObejctName = "";
     }
 
@@ -73,6 +74,11 @@ namespace ValnoTix
       if (Select.Enabled != enabled)
       {
         Select.Enabled = enabled;
+      }
+
+      if (Clear.Enabled != enabled)
+      {
+        Clear.Enabled = enabled;
       }
 
       // The error background applies only while enabled; a disabled row always reverts to the
