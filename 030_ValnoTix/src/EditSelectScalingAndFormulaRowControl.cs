@@ -58,6 +58,7 @@ namespace ValnoTix
 
             InitializeComponent();
             toolTip = new ToolTip();
+            Disposed += (s, e) => toolTip.Dispose();
             sourceObjectName = "";
         }
 
