@@ -35,6 +35,7 @@ namespace ValnoTix
 
             InitializeComponent();
             toolTip = new System.Windows.Forms.ToolTip();
+            Disposed += (s, e) => toolTip.Dispose();
 
             translatedStrings = IN_translatedstring;
             myContextMenuStrip.Opening += ContextMenuStrip_Opening;
@@ -210,12 +211,14 @@ namespace ValnoTix
         /// </summary>
         private void InnerTextBox_DoubleClick(object o, EventArgs p)
         {
-            var eBox = new SimpleEditor();
-            eBox.TraslateButtonText("Ok", "Cancel");
-            eBox.EditorText = InnerTextBox.Text;
-            if (eBox.ShowDialog() == DialogResult.OK)
+            using (var eBox = new SimpleEditor())
             {
-                InnerTextBox.Text = eBox.EditorText;
+                eBox.TraslateButtonText("Ok", "Cancel");
+                eBox.EditorText = InnerTextBox.Text;
+                if (eBox.ShowDialog() == DialogResult.OK)
+                {
+                    InnerTextBox.Text = eBox.EditorText;
+                }
             }
         }
 
