@@ -26,6 +26,7 @@ namespace ValnoTix
             var sb = new StringBuilder();
             foreach (var p in props)
             {
+                if (p.GetIndexParameters().Length > 0) continue;
                 sb.AppendLine(p.Name + ": " + p.GetValue(obj, null));
             }
             return sb.ToString();
