@@ -121,7 +121,7 @@ namespace ValnoTix
             // This timer drives ComputeHeight, which keeps floating custom editors lined up with
             // their cells. Stopping it would leave them misplaced after scrolling or resizing
             // until something else refreshes them.
-            this.refreshTimer = new Timer();
+            this.refreshTimer = new Timer(this.components);
             refreshTimer.Interval = 250; // every 250 ms = 4 times per second
             refreshTimer.Tick += new EventHandler(refreshTimer_Tick);
             refreshTimer.Enabled = true;
@@ -358,7 +358,7 @@ namespace ValnoTix
             }
 
             // Set Title row visibility.
-            SetRowVisibility(TitleRow, this.groups[groupIndex].Logicallyisible && titleRowMustBeHidden && ((string)TitleRow.Cells[0].Value != ""));
+            SetRowVisibility(TitleRow, this.groups[groupIndex].Logicallyisible && (!this.groups[groupIndex].Uivisible || titleRowMustBeHidden) && ((string)TitleRow.Cells[0].Value != ""));
 
             ComputeHeight();
         }
@@ -1112,9 +1112,9 @@ namespace ValnoTix
 
             ctrl.Tag = n;
             ctrl.Location = propertyGrid.GetCellDisplayRectangle(1, n, true).Location;
-            // A negative customHeight keeps the template row height. Otherwise the row takes that
+            // A customHeight of zero or less keeps the template row height. Otherwise the row takes that
             // height and the editor fills the resized cell.
-            if (customHeight < 0)
+            if (customHeight <= 0)
             {
                 ctrl.Size = propertyGrid.GetCellDisplayRectangle(1, n, true).Size;
             }
@@ -1960,14 +1960,17 @@ namespace ValnoTix
                     StringFormat sf = new StringFormat();
                     sf.LineAlignment = StringAlignment.Center;
                     sf.Alignment = StringAlignment.Center;
-                    Brush brush = new SolidBrush(combo.ForeColor);
-                    if ((e.State & DrawItemState.Selected) == DrawItemState.Selected)
+                    using (Brush foreBrush = new SolidBrush(combo.ForeColor))
                     {
-                        brush = SystemBrushes.HighlightText;
+                        Brush brush = foreBrush;
+                        if ((e.State & DrawItemState.Selected) == DrawItemState.Selected)
+                        {
+                            brush = SystemBrushes.HighlightText;
+                        }
+                        // Selected items use the highlight text brush so they stay readable on the
+                        // highlight background.
+                        e.Graphics.DrawString(combo.Items[e.Index].ToString(), combo.Font, brush, e.Bounds, sf);
                     }
-                    // Selected items use the highlight text brush so they stay readable on the
-                    // highlight background.
-                    e.Graphics.DrawString(combo.Items[e.Index].ToString(), combo.Font, brush, e.Bounds, sf);
                 }
             }
         }
@@ -2044,6 +2047,8 @@ namespace ValnoTix
                     int imgTop = e.CellBounds.Top + (e.CellBounds.Height - imgHeight) / 2;
 
                     e.Graphics.DrawImage(currentIcon, new Rectangle(imgLeft, imgTop, imgWidth, imgHeight));
+                    iconDown.Dispose();
+                    iconUp.Dispose();
 
                     e.Handled = true;
                 }
