@@ -91,6 +91,9 @@ namespace VelriNex
         [DllImport("lib_mdf.dll", EntryPoint = "mdf_getErrorMsg")]
         static extern int mdf_getErrorMsg(int errorCode, String error_msg, int errorLength);
 
+        [DllImport("lib_mdf.dll", EntryPoint = "mdf_getErrorMsg")]
+        static extern int mdf_getErrorMsg(int errorCode, StringBuilder error_msg, int errorLength);
+
         [DllImport("lib_mdf.dll", EntryPoint = "mdf_clearLibData")]
         static extern void mdf_clearLibData();
 
@@ -110,6 +113,9 @@ namespace VelriNex
                 Byte[] xmlbuffer = new Byte[s];
 
                 readAccessor.ReadArray(4, xmlbuffer, 0, xmlbuffer.Length);
+
+                readAccessor.Dispose();
+                mmf.Dispose();
 
                 String xmlstring = enc.GetString(xmlbuffer, 0, xmlbuffer.Length);
 
@@ -160,13 +166,13 @@ namespace VelriNex
                         cError = "";
 
                         int nLength = 255;
-                        cError = new string(' ', nLength);
+                        StringBuilder sbError = new StringBuilder(nLength);
 
-                        mdf_getErrorMsg(cc, cError, nLength);
+                        mdf_getErrorMsg(cc, sbError, nLength);
 
                         nError = cc;
 
-                        cError = RemoveNulls(cError);
+                        cError = RemoveNulls(sbError.ToString());
 
                     }
 
@@ -181,13 +187,13 @@ namespace VelriNex
                         cError = "";
 
                         int nLength = 255;
-                        cError = new string(' ', nLength);
+                        StringBuilder sbError = new StringBuilder(nLength);
 
-                        mdf_getErrorMsg(cc, cError, nLength);
+                        mdf_getErrorMsg(cc, sbError, nLength);
 
                         nError = cc;
 
-                        cError = RemoveNulls(cError);
+                        cError = RemoveNulls(sbError.ToString());
                     }
 
                     
@@ -418,7 +424,8 @@ namespace VelriNex
                 }
                 catch (Exception ex)
                 {
-                    
+                    nError = Marshal.GetHRForException(ex);
+                    cError = ex.Message;
                 }
 
                 try
@@ -492,6 +499,7 @@ namespace VelriNex
 
             for (int i = 0; i < yValues.Length; i++)
             {
+                if (yValues[i] == null) continue;
                 DataRow drc = xmlChannelsTable.NewRow();
 
                 drc["fileName"] = RemoveInvalidChars(ECTSCLibrary2.XML.RemoveInvalidXmlChars(yValues[i].GetFileName()));
@@ -517,6 +525,7 @@ namespace VelriNex
 
             for (int i = 0; i < xValues.Length; i++)
             {
+                if (xValues[i] == null) continue;
                 DataRow drv = xmlValuesTable.NewRow();
 
                 drv["fileName"] = RemoveInvalidChars(ECTSCLibrary2.XML.RemoveInvalidXmlChars(xValues[i].GetFileName()));
@@ -693,6 +702,7 @@ namespace ChannelExport
             if (args.Length != 4) // first element is the executable name
             {
                 // No file name specified
+                Environment.ExitCode = 1;
                 System.Windows.Forms.Application.Exit();
                 return;
             }
@@ -757,6 +767,7 @@ namespace ChannelExport
             }
             catch
             {
+                Environment.ExitCode = 1;
             }
         }
     }
