@@ -331,7 +331,8 @@ namespace EvteLio
 					
 					//Aggiungi voce alla lista della combo box del trigger
 					//Add entry to list of trigger combo box
-					using (Graphics g = Graphics.FromImage(new Bitmap(1, 1)))
+					using (Bitmap measureBitmap = new Bitmap(1, 1))
+					using (Graphics g = Graphics.FromImage(measureBitmap))
 					{
 						SizeF textSize = g.MeasureString(oSC.name, this.Font);
 						int sizeToAdd = (int)(textSize.Width + 40);
