@@ -707,8 +707,10 @@ namespace EvteLio
                         var source = kM6mr7ESv1o[source_index];
                         recuperaDaLista(source);
                     }
-                    catch
+                    catch (Exception ex)
                     {
+                        tLsmZhMqvqg.SuperPostSeriesChange();
+                        CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message);
                     }
                 }
             }
@@ -776,7 +778,8 @@ namespace EvteLio
 
         private void AcquisitionsGrid_KeyDown(object sender, KeyEventArgs e)
         {
-            OpenSelectedAcquisition();
+            if (e.KeyCode == Keys.Enter)
+                OpenSelectedAcquisition();
         }
 
         private void apriFileConChartingTool(string path)
