@@ -50,13 +50,13 @@ namespace EvteLio
 
 				for (int i = 0; i < n; i++)
 				{
-					// Each record gets m elements, so m is the per-record length and is also
-					// stored as NTransducers.
+					// Each record gets m elements, so m is the per-record length; the record
+					// count n is stored as NTransducers.
 					Array[i] = new ADCArray(m);
 				}
 
 				N = n;
-				NTransducers = m;
+				NTransducers = n;
 			}
 		}
 		#endregion
