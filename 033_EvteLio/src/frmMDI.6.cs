@@ -285,7 +285,8 @@ namespace EvteLio
 					gridRow["EnabledChannel"].Value = false;
 					gridRow["AutoScale"].Value = false;
 					superGridControl1.PrimaryGrid.Rows.Add(gridRow);
-					using (Graphics graphics = Graphics.FromImage(new Bitmap(1, 1)))
+					using (Bitmap bitmap = new Bitmap(1, 1))
+					using (Graphics graphics = Graphics.FromImage(bitmap))
 					{
 						SizeF sizeF = graphics.MeasureString(oscilloscopeChannel.name, Font);
 						// The width is the measured name plus 40 of padding, never below the 200
