@@ -13,9 +13,10 @@ namespace NByte
         {
             _start = par_address;
             _length = par_nbyte;
-            if ((_start + _length) >= 0)
+            ulong sum = (ulong)_start + _length;
+            if (sum > 0)
             {
-                _end = (_start + _length) - 1;
+                _end = (sum - 1) > uint.MaxValue ? uint.MaxValue : (uint)(sum - 1);
             }
             else
             {
