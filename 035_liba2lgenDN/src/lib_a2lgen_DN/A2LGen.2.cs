@@ -21,6 +21,7 @@ namespace lib_a2lgen_DN
             }
             var sOffset = ChangeIndent(0);
             double offset, factor, ratio, shift;
+            var start = output.Length;
             output.Append(sOffset).Append("/begin COMPU_METHOD ");
             output.Append(o.FactoryName).Append(".CONV").Append(StaticClass.LineEnding);
             output.Append(sOffset).Append("\t").Append("\"").Append(o.Unit).Append("\"").Append(StaticClass.LineEnding);
@@ -65,12 +66,13 @@ namespace lib_a2lgen_DN
                 {
                     var key = new ScalingEntry {Id = o.Format3};
                     // An unknown scaling id counts as one error and stops this record. The lines
-                    // already appended to output are kept.
+                    // already appended to output for it are removed.
                     if (!scalingList.ScalingsById.ContainsKey(key.Id))
                     {
                         warnings.Append("Var_ScalingID >").Append(o.Format3)
                             .Append("< not found!!! Variable name : ").Append(o.FactoryName).Append(StaticClass.LineEnding);
                         errorCount++;
+                        output.Length = start;
                         return;
                     }
                     scalingList.ScalingsById.TryGetValue(key.Id, out var value);
