@@ -12,6 +12,7 @@ namespace lib_a2lgen_DN
             string sTemp;
             string temp = "";
             string s = ChangeIndent(0);
+            int start = output.Length;
             output.Append(s).Append("/begin COMPU_METHOD ");
             output.Append(var.ReferenceName).Append(".val.CONV");
             output.Append(StaticClass.ErrorLineEnd);
@@ -48,12 +49,13 @@ namespace lib_a2lgen_DN
                 output.Append(StaticClass.ErrorLineEnd);
                 key.Id = var.Suffix;
                 // When the scaling id is missing, a warning is logged and the error count goes up.
-                // The method then returns with the COMPU_METHOD block already opened and never
-                // closed, and no CHARACTERISTIC block follows for this variable.
+                // The method then drops the partly written COMPU_METHOD block and returns, and no
+                // CHARACTERISTIC block follows for this variable.
                 if (!scalingList.ScalingsById.ContainsKey(key.Id))
                 {
                     warnings.Append("Var_ScalingID" + " >" + var.Suffix + "< not found!!!" + " Variable name : " + var.ReferenceName + StaticClass.ErrorLineEnd);
                     errorCount++;
+                    output.Length = start;
                     return;
                 }
                 scalingList.ScalingsById.TryGetValue(key.Id, out ScalingEntry variablesOfTable);
