@@ -22,6 +22,7 @@ namespace lib_a2lgen_DN
 
             string s = ChangeIndent(0);
 
+            int start = output.Length;
             output.Append(s).Append("/begin COMPU_METHOD ");
             output.Append(ObjSingleLable.FactoryName).Append(".val.CONV \"Conversione valori\"").Append(StaticClass.NewLine);
 
@@ -58,9 +59,10 @@ namespace lib_a2lgen_DN
                 {
                     warnings.Append("Var_ScalingID >").Append(ObjSingleLable.ScalingId).Append("< not found!!! Variable name : ").Append(ObjSingleLable.FactoryName).Append(StaticClass.NewLine);
                     errorCount++;
-                    // A missing scaling stops this record here, after the warning and count.
-                    // Nothing further is written for it, including the breakpoint conversion and
-                    // the CHARACTERISTIC block.
+                    output.Length = start;
+                    // A missing scaling stops this record here, after the warning and count. The
+                    // lines already written for it are removed, and nothing further is written,
+                    // including the breakpoint conversion and the CHARACTERISTIC block.
                     return;
                 }
                 else
@@ -117,8 +119,9 @@ namespace lib_a2lgen_DN
                 {
                     warnings.Append("BreakPoint1_ScalingID >").Append(ObjSingleLable.BreakPoint1ScalingId).Append("< not found!!! Variable name : ").Append(ObjSingleLable.FactoryName).Append(StaticClass.NewLine);
                     errorCount++;
+                    output.Length = start;
                     // A missing axis scaling also stops the record. The value conversion written
-                    // above is already in the output at this point.
+                    // above is removed with the rest of it.
                     return;
                 }
                 else
@@ -351,6 +354,7 @@ namespace lib_a2lgen_DN
 
             string s2 = ChangeIndent(0);
 
+            int start = output.Length;
             output.Append(s2).Append("/begin COMPU_METHOD ");
             output.Append(ObjSingleLabelIETK.FactoryName).Append(".val.CONV").Append(StaticClass.NewLine);
 
@@ -360,6 +364,7 @@ namespace lib_a2lgen_DN
             if (tableNames.Contains(ObjSingleLabelIETK.ScalingId))
             {
                 strCalFormat = "\"%3.0\"";
+                output.Append(s2).Append("\t").Append("\"").Append("\"").Append(StaticClass.NewLine);
                 output.Append(s2).Append("\t").Append("TAB_VERB ").Append("\"").Append("%3.0").Append("\"").Append(" ").Append("\"").Append("\"").Append(StaticClass.NewLine);
                 output.Append(s2).Append("\t").Append("COMPU_TAB_REF ").Append(ObjSingleLabelIETK.ScalingId).Append(StaticClass.NewLine);
 
@@ -387,6 +392,7 @@ namespace lib_a2lgen_DN
                 {
                     warnings.Append("Var_ScalingID >").Append(ObjSingleLabelIETK.ScalingId).Append("< not found!!! Variable name : ").Append(ObjSingleLabelIETK.FactoryName).Append(StaticClass.NewLine);
                     errorCount++;
+                    output.Length = start;
                     return;
                 }
                 else
