@@ -16,6 +16,7 @@ namespace lib_a2lgen_DN
             string signedPrefix = "";
             ScalingEntry currScaling = new ScalingEntry();
             string sP0 = ChangeIndent(0);
+            int start = output.Length;
             output.Append(sP0 + "/begin COMPU_METHOD ");
             output.Append(currKnTab.Name + ".val.CONV" + StaticClass.strLineEnd);
             output.Append(sP0 + "\t" + "\"" + "\"" + StaticClass.strLineEnd);
@@ -52,6 +53,7 @@ namespace lib_a2lgen_DN
                 {// error Scaling Id not found in calibrationScalingList
                     warnings.Append("Var_ScalingID >" + currKnTab.RecordLayout + "< not found!!! Variable name : "  + currKnTab.Name + StaticClass.strLineEnd);
                     errorCount ++;
+                    output.Length = start;
                     return;
                 }
                 // The six COEFFS lines hold a, b, c, d, e and f in that order: 0, -MaxEdit, Max,
@@ -149,6 +151,7 @@ namespace lib_a2lgen_DN
             string cTabConv;
             ScalingEntry currScaling = new ScalingEntry();
             string sP0 = ChangeIndent(0);
+            int start = output.Length;
             output.Append(sP0 + "/begin COMPU_METHOD ");
             output.Append(brkPoint.FactoryName + ".bkp.CONV" + " \"Conversione bkp\"" + StaticClass.strLineEnd);
             // A ScalingId found in tableNames selects the verbal-table conversion, and the fixed
@@ -180,6 +183,7 @@ namespace lib_a2lgen_DN
                 {   // error Scaling Id not found in calibrationScalingList
                     warnings.Append("BreakPoint1_ScalingID >" + brkPoint.ScalingId + "< not found!!! Variable name : " + brkPoint.FactoryName + StaticClass.strLineEnd);
                     errorCount++;
+                    output.Length = start;
                     return;
                 }
                 else
@@ -264,6 +268,7 @@ namespace lib_a2lgen_DN
             ScalingEntry currScaling = new ScalingEntry();
             string signedPrefix = "";
             string sP0 = ChangeIndent(0);
+            int start = output.Length;
             output.Append(sP0 + "/begin COMPU_METHOD ");
             output.Append(currCurve.FactoryName + ".val.CONV" + " \"Conversione valori\"" + StaticClass.strLineEnd);
             // The branch is picked by ScalingId, the same way as in WriteAxisPts.
@@ -296,6 +301,7 @@ namespace lib_a2lgen_DN
                 {   // error Scaling Id not found in calibrationScalingList
                     warnings.Append("Var_ScalingID >" + currCurve.ScalingId + "< not found!!! Variable name : " + currCurve.FactoryName + StaticClass.strLineEnd);
                     errorCount++;
+                    output.Length = start;
                     return;
                 }
                 else
@@ -365,6 +371,7 @@ namespace lib_a2lgen_DN
             {
                 warnings.Append("Shared Axis >" + currCurve.BreakPoint1FactoryName + "< not found!!!" + StaticClass.strLineEnd);
                 errorCount++;
+                output.Length = start;
                 return;
             }
             // From here on, the axis record comes from sharedAxes. The temporary record above only
