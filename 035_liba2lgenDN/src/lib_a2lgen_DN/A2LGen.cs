@@ -767,7 +767,7 @@ namespace lib_a2lgen_DN
                             string[] split = fll.Split(new string[] { "MEMORY_SEGMENT" }, StringSplitOptions.None);
                             if (split.Length > 1)
                             {
-                                mergedString = split[1];
+                                mergedString = StripComments(split[1]);
                             }
                             else mergedString = "";
                         }
@@ -786,7 +786,7 @@ namespace lib_a2lgen_DN
                             {
                                 uint adr = 0;
                                 uint len = 0;
-                                if (msparam.Length >= 6)
+                                if (msparam.Length >= 7)
                                 {
                                     // Values may be hex with a 0x prefix or decimal. For example,
                                     // "0x1000" gives 4096.
@@ -814,7 +814,7 @@ namespace lib_a2lgen_DN
                         }
                         else if (msFlag)
                         {
-                            mergedString += fll + " ";
+                            mergedString += StripComments(fll) + " ";
                         }
                     }
                 }
