@@ -50,6 +50,8 @@ namespace lib_a2lgen_DN
         parser = new IniParser.FileIniDataParser();
         // a temporary file name is created
         var inifilenametmp = System.IO.Path.GetTempFileName();
+        try
+        {
 
         // to get a UTF8 encoded INI file that can be correcty parsed
         string[] linesIni = System.IO.File.ReadAllLines(iniFilename);
@@ -70,6 +72,7 @@ namespace lib_a2lgen_DN
           if ((parser is null) || (inidataOK["MOD_PAR"].Count == 0) || (inidataOK["MOD_COMMON"].Count == 0))
           {
             parser = null;
+            inidataOK = null;
             result = 1;    // missing or wrong or incomplete INI file!
           }
         }
@@ -78,10 +81,15 @@ namespace lib_a2lgen_DN
           Exceptionstring = ex.Message;
           // Any parse failure is only a warning; the message is kept for the error log.
           parser = null;
+          inidataOK = null;
           result = 1;    // missing or wrong INI file!
         }
+        }
+        finally
+        {
         // The temp file is deleted whether or not parsing succeeded.
         System.IO.File.Delete(inifilenametmp);
+        }
       }
 
       if (string.IsNullOrEmpty(outFilename))
