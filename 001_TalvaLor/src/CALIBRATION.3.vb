@@ -127,7 +127,7 @@ Partial Public Class Calibration
         Dim Ordered_rows As DataRow()
         Dim indexG As Integer
         'Lavoriamo sui gruppi generali su tutta la tabella.
-        Ordered_rows = db.Tables("Groups").Select()
+        Ordered_rows = If(db.Tables.Contains("Groups"), db.Tables("Groups").Select(), New DataRow() {})
 
         ' Rows are taken in Select order, and each row becomes the next group from index 1.
         For indexG = 0 To Ordered_rows.Length - 1
@@ -404,7 +404,7 @@ Partial Public Class Calibration
                         'table is read all in one vector.
                         ' when the calibration is online check can be made only if response timeout is high
 
-                        If BasicCalibrationInfo.TabelType = 1 AndAlso BasicCalibrationInfo.num_bytes_tabella < byte_finaleNOMETAB Then
+                        If BasicCalibrationInfo.TabelType = 1 AndAlso BasicCalibrationInfo.num_bytes_tabella <= byte_finaleNOMETAB Then
                             ' Only TabelType 1 tables are checked against num_bytes_tabella.
                             ' Message 173 shows, for example, "  16 < 17", and the load stops.
                             If Not HideMsg Then Filtered_Gestione_MsgBox(silent_mode, parentform, TextDataSet, DictionaryDataSet, _languageCode, MsgBoxStyle.OkOnly, 173, "  " & Trim(Str(BasicCalibrationInfo.num_bytes_tabella)) & " < " & Trim(Str(byte_finaleNOMETAB)))
