@@ -216,7 +216,7 @@ Partial Public Class Calibration
 
                 Case 62
                     X0 = offsett + 0
-                    Y0 = offsett + 0
+                    X1 = offsett + 0
                     offsett = 0
 
                     Y0 = offsett + 0
