@@ -319,7 +319,6 @@ Partial Public Class Calibration
                     modificato = True
                 Else
                     'Problems with crc calculation (no support in crc library or other reasons)
-                    db.Dispose()
                     ' On this path the output file still holds the converted image, without the
                     ' name or checksum changes.
                     CreaFileBinarioCheContieneIDatiDellaCalibrazione = False
@@ -578,9 +577,10 @@ Partial Public Class Calibration
 
                                 ' In silent mode the first entry is taken without asking. If no
                                 ' row matched the target position, items is empty: silent mode
-                                ' then throws ArgumentOutOfRangeException on items(0), and
-                                ' otherwise an empty picker is shown.
-                                If items.Count = 1 Or silentmode Then
+                                ' then returns False, and otherwise an empty picker is shown.
+                                If items.Count = 0 And silentmode Then
+                                    ret = False
+                                ElseIf items.Count = 1 Or silentmode Then
                                     TabellaSelezionataBase1 = items(0).ID
                                     Partenza = items(0).Partenza
                                     Arrivo = items(0).Arrivo
@@ -638,12 +638,18 @@ Partial Public Class Calibration
                                         ret = False
                                         frmLst.Dispose()
                                     Else
-                                        TabellaSelezionataBase1 = CInt(Val(frmLst.My_Record(0).Item("ID")))
-                                        Partenza = CULng(ValTollerante_EsaDecSeparatori(CStr(frmLst.My_Record(0).Item("Start")), False))
-                                        Arrivo = CULng(ValTollerante_EsaDecSeparatori(CStr(frmLst.My_Record(0).Item("End")), False))
-                                        riempimento = CByte(ValTollerante_EsaDecSeparatori(CStr(frmLst.My_Record(0).Item("FillByte")), False))
-                                        ret = True
-                                        frmLst.Dispose()
+                                        Try
+                                            TabellaSelezionataBase1 = CInt(Val(frmLst.My_Record(0).Item("ID")))
+                                            Partenza = CULng(ValTollerante_EsaDecSeparatori(CStr(frmLst.My_Record(0).Item("Start")), False))
+                                            Arrivo = CULng(ValTollerante_EsaDecSeparatori(CStr(frmLst.My_Record(0).Item("End")), False))
+                                            riempimento = CByte(ValTollerante_EsaDecSeparatori(CStr(frmLst.My_Record(0).Item("FillByte")), False))
+                                            ret = True
+                                        Catch
+                                            tmpdataset1.Dispose()
+                                            Throw
+                                        Finally
+                                            frmLst.Dispose()
+                                        End Try
                                     End If
                                 End If
                             End If
