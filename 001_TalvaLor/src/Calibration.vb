@@ -415,20 +415,23 @@ Partial Public Class Calibration
 
         If silent_mode Then
 
-            If (MyStyle And MsgBoxStyle.OkOnly) = MsgBoxStyle.OkOnly Then
+            Dim buttons As MsgBoxStyle = MyStyle And (MsgBoxStyle.OkCancel Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.YesNo)
+            Dim defaultButton As MsgBoxStyle = MyStyle And (MsgBoxStyle.DefaultButton2 Or MsgBoxStyle.DefaultButton3)
+
+            If buttons = MsgBoxStyle.OkOnly Then
                 Return MsgBoxResult.Ok
             End If
 
-            If (MyStyle And MsgBoxStyle.OkCancel) = MsgBoxStyle.OkCancel Then
-                If (MyStyle And MsgBoxStyle.OkOnly) = MsgBoxStyle.OkOnly Then
+            If buttons = MsgBoxStyle.OkCancel Then
+                If defaultButton = MsgBoxStyle.DefaultButton1 Then
                     Return MsgBoxResult.Ok
                 Else
                     Return MsgBoxResult.Cancel
                 End If
             End If
 
-            If (MyStyle And MsgBoxStyle.AbortRetryIgnore) = MsgBoxStyle.AbortRetryIgnore Then
-                If (MyStyle And MsgBoxStyle.OkOnly) = MsgBoxStyle.OkOnly Then
+            If buttons = MsgBoxStyle.AbortRetryIgnore Then
+                If defaultButton = MsgBoxStyle.DefaultButton1 Then
                     Return MsgBoxResult.Abort
                 ElseIf (MyStyle And MsgBoxStyle.DefaultButton2) = MsgBoxStyle.DefaultButton2 Then
                     Return MsgBoxResult.Retry
@@ -438,8 +441,8 @@ Partial Public Class Calibration
 
             End If
 
-            If (MyStyle And MsgBoxStyle.AbortRetryIgnore) = MsgBoxStyle.YesNoCancel Then
-                If (MyStyle And MsgBoxStyle.OkOnly) = MsgBoxStyle.OkOnly Then
+            If buttons = MsgBoxStyle.YesNoCancel Then
+                If defaultButton = MsgBoxStyle.DefaultButton1 Then
                     Return MsgBoxResult.Yes
                 ElseIf (MyStyle And MsgBoxStyle.DefaultButton2) = MsgBoxStyle.DefaultButton2 Then
                     Return MsgBoxResult.No
@@ -448,16 +451,16 @@ Partial Public Class Calibration
                 End If
             End If
 
-            If (MyStyle And MsgBoxStyle.AbortRetryIgnore) = MsgBoxStyle.YesNo Then
-                If (MyStyle And MsgBoxStyle.OkOnly) = MsgBoxStyle.OkOnly Then
+            If buttons = MsgBoxStyle.YesNo Then
+                If defaultButton = MsgBoxStyle.DefaultButton1 Then
                     Return MsgBoxResult.Yes
                 ElseIf (MyStyle And MsgBoxStyle.DefaultButton2) = MsgBoxStyle.DefaultButton2 Then
                     Return MsgBoxResult.No
                 End If
             End If
 
-            If (MyStyle And MsgBoxStyle.AbortRetryIgnore) = MsgBoxStyle.RetryCancel Then
-                If (MyStyle And MsgBoxStyle.OkOnly) = MsgBoxStyle.OkOnly Then
+            If buttons = MsgBoxStyle.RetryCancel Then
+                If defaultButton = MsgBoxStyle.DefaultButton1 Then
                     Return MsgBoxResult.Retry
                 ElseIf (MyStyle And MsgBoxStyle.DefaultButton2) = MsgBoxStyle.DefaultButton2 Then
                     Return MsgBoxResult.Cancel
