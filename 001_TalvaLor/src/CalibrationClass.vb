@@ -143,6 +143,7 @@ prova:
                             End If
 
                             i = Val(frm_1.My_Record(0).Item("Index"))
+                            frm_1.Dispose()
 
                         End If
 
