@@ -22,7 +22,8 @@ Public Module CalibrationModule
 
     ''' <summary>
     ''' Writes the buffer in the format chosen by the extension. Returns False for an unknown
-    ''' extension or a failed conversion; errormessage is set only for conversion failures.
+    ''' extension, a failed XML write or a failed conversion; errormessage is set only for XML
+    ''' write and conversion failures.
     ''' </summary>
     Public Function SalvaBuffer(ByVal StartAddressRAM As ULong, ByVal filedestinazione As String, ByVal BufferTabella_Scaricata() As Byte, ByVal sizeAddressSpace_in As Int32, ByVal Binary_Format As Boolean, ByVal DeviceFileFullPathWithMultiDeviceIDIFRequired As String, ByVal DescriptorName As String, ByRef errormessage As String) As Boolean
 
@@ -64,11 +65,12 @@ Public Module CalibrationModule
                     mydt.Rows.Add(myrow1)
 
                     ' WriteSchema puts the column definitions in the file so it reads back as the
-                    ' same table. Exceptions are only printed, and the function still returns
-                    ' True.
+                    ' same table. Exceptions are printed, and the function returns False.
                     ds1.WriteXml(filedestinazione, XmlWriteMode.WriteSchema)
                 Catch ex As Exception
                     SuperDebugPrint(ex.Message)
+                    errormessage = ex.Message
+                    Return False 'errore
                 End Try
 
             ' Binary_Format chooses raw bytes or the table text writer; SalvaBufferSRecord always
@@ -131,8 +133,8 @@ Public Module CalibrationModule
                 Dim StartAddressRealRAM32 As UInt32 = StartAddressRAM
 
                 Dim res1 As Integer
-                Dim errormessage_old As String = ""
-                Dim l As Integer
+                Dim errormessage_old As String = Space(255)
+                Dim l As Integer = 255
 
 
                 Dim FullPathSorgente As String = My.Computer.FileSystem.SpecialDirectories.Temp & "\Bin.tmp"
@@ -154,8 +156,8 @@ Public Module CalibrationModule
                 Dim StartAddressRealRAM32 As UInt32 = StartAddressRAM
 
                 Dim res1 As Integer
-                Dim errormessage_old As String = ""
-                Dim l As Integer
+                Dim errormessage_old As String = Space(255)
+                Dim l As Integer = 255
 
 
                 Dim FullPathSorgente As String = My.Computer.FileSystem.SpecialDirectories.Temp & "\Bin.tmp"
