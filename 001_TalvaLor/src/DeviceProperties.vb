@@ -196,7 +196,7 @@ Public Module DeviceProperties
                     KernelBase = CInt(Val(LocalDataSet.Tables("PrgProgrammerHeader").Rows(0)("KernelID"))) + 80
 
                     ' KernelID 1 gives "0x7a1".
-                    ValoreDefaultKernelCanId = "0x7a" & Hex(LocalDataSet.Tables("PrgProgrammerHeader").Rows(0)("KernelID"))
+                    ValoreDefaultKernelCanId = "0x" & Hex(&H7A0 + CInt(Val(LocalDataSet.Tables("PrgProgrammerHeader").Rows(0)("KernelID")))).ToLower
 
                 End If
             Else
