@@ -89,6 +89,9 @@ Public Class ECTLimitsClass : Implements IDisposable
 
         '------------------------------------------------------------------------------------------
         'inizio start address tabelle modificabili
+        If sel_table_editable_type.Length = 0 Then
+            GoTo EXT_REALTIME
+        End If
         Base.IndirizzoAssolutoInizioTab1 = ECTCommObj.Get_XA_AMMStartAddress(True, device_name1, sel_table_editable_type(0), "XA_AMMStartAddress")
         ' This start address always comes from the first editable table, whatever index was
         ' requested.
@@ -242,14 +245,14 @@ EXT_REALTIME:
             End If
         Else
             ' Any size other than 2 is read as one byte per value. The first goes to valore1(0)
-            ' and the second, read one address later, to valore2(1). So a caller computing (1)*256
-            ' + (0) sees the second byte multiplied by 256.
+            ' and the second, read one address later, to valore2(0). So a caller computing (1)*256
+            ' + (0) sees each byte unscaled.
             CurrentoffsetExternVar = 1
             IncMainCycleIN = 1 'parto da 0 e arrivo a 1 (max), oppure parto a 0 e tomo a zero.
             StartMainCycleIN = 0
             EndMainCycleIN = 0
-            StartMainCycleOUT = 1
-            EndMainCycleOUT = 1
+            StartMainCycleOUT = 0
+            EndMainCycleOUT = 0
         End If
 
 
@@ -558,9 +561,15 @@ EXT_REALTIME:
 
                 Next
 
+            Else
+                dbclock.Dispose()
+                Return False
             End If
 
 
+        Else
+            dbclock.Dispose()
+            Return False
         End If
 
         dbclock.Dispose()
