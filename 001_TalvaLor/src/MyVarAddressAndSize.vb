@@ -147,6 +147,7 @@ Public Class MyVarAddressAndSize
 					FSTtype = -1
 					ECTCommObj.DevIDVAR(DeviceName).GetVariableMapAT(FactoryName, "", "", FSTtype, FSTAddress, FSTSize, FSTOffset)
 					If FSTtype >= 0 And FSTAddress >= 0 And FSTSize > 0 Then
+						VarSource.FactoryName = FactoryName
 						VarSource(on_line_mode).SetAddress(FSTAddress)
 						VarSource.VariableDesignedSize(on_line_mode) = FSTSize
 						VarSource.CustomSize(on_line_mode) = FSTSize
