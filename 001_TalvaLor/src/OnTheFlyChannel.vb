@@ -363,7 +363,7 @@ Public Class OnTheFlyChannel
     Public Sub AssegnaValoreDaBuffer(ByRef CanRxBuffer() As Byte)
 
         Dim dblValue As Double
-        Dim OK_flag As Boolean
+        Dim OK_flag As Boolean = True
 
         If valueIs_float Then
             ' ===================
@@ -436,8 +436,8 @@ Public Class OnTheFlyChannel
 
         End If
 
-        ' Set true on every call. OK_flag from the buffer readers is not checked.
-        EsitoUltimaLettura = True
+        ' Follows OK_flag from the buffer readers. The string path leaves it true.
+        EsitoUltimaLettura = OK_flag
 
     End Sub
 
