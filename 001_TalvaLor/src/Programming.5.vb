@@ -362,10 +362,10 @@ Partial Public Class Programming
             ' bytes copied to indices &H4000 to &H40FF.
             OFFSET_1 = AdrStartTab - AdrStartBin
             For J = 0 To NumBytesMap - 1
-                ' Two limits are checked for every byte. Bytes whose address lies past the last
-                ' address covered by the binary file are dropped. The map file may also be shorter
+                ' Three limits are checked for every byte. Bytes whose address lies outside the
+                ' addresses covered by the binary file are dropped. The map file may also be shorter
                 ' than the declared range.
-                If J + AdrStartTab <= AdrStartBin + lenBin - 1 Then
+                If J + AdrStartTab >= AdrStartBin And J + AdrStartTab <= AdrStartBin + lenBin - 1 Then
                     If J < BuffoneTab.Length Then BuffoneBin(OFFSET_1 + J) = BuffoneTab(J)
                 End If
             Next
@@ -406,7 +406,7 @@ Partial Public Class Programming
             End If
         End If
         '     AdrStopBin-AdrStartBin < 1 MB E' UN CONTROLLO PER VEDERE CHE NON SIA ANNUS : 11111111
-        If Indirizzo_interno_a_file <= 0 Or (Trim(NomeFileTab) <> "" And (AdrStopBin > AdrStartBin And (AdrStopBin - AdrStartBin < 1024 * 1024)) And (AdrStopTab > AdrStartTab And (AdrStopTab - AdrStartTab < 1024 * 1024))) Or (Trim(NomeFileTab) = "" And AdrStopBin > AdrStartBin And AdrStopBin - AdrStartBin < 1024 * 1024) Then
+        If (Indirizzo_interno_a_file <= 0 And Trim(NomeFileTab) = "") Or (Indirizzo_interno_a_file > 0 And Trim(NomeFileTab) <> "" And (AdrStopBin > AdrStartBin And (AdrStopBin - AdrStartBin < 1024 * 1024)) And (AdrStopTab > AdrStartTab And (AdrStopTab - AdrStartTab < 1024 * 1024))) Or (Trim(NomeFileTab) = "" And AdrStopBin > AdrStartBin And AdrStopBin - AdrStartBin < 1024 * 1024) Then
             Leggi_Indirizzi = True
             Exit Function
         End If
