@@ -159,7 +159,7 @@ Partial Public Class Programming
         Else
 
             If tablelocal.Columns.Contains(App_ResetECUAddress) Then
-                If CStr(Program_row_bootloader(0)(App_ResetECUAddress)) = "" Then
+                If Convert.ToString(Program_row_bootloader(0)(App_ResetECUAddress)) = "" Then
                     If DaLineaDiComando Then
                     Else
                         Filtered_Gestione_MsgBox(owner, _commonMenu, _commonMenu, DialogTitle, MsgBoxStyle.OkOnly, 72, {App_ResetECUAddress, tablelocal.TableName})
@@ -185,9 +185,9 @@ Partial Public Class Programming
                         ' devo leggere l'esito della scrittura
                         _communication.SCO_ReadDataCAN(StaticTableMode, nomefiledb, MyCtrlWin_identification.VarAddressAndSize.VarSource(StaticTableMode).ReadOnlyAddressValue, MyCtrlWin_identification.VarAddressAndSize.VarSource.VariableDesignedSize(StaticTableMode), retrycount, timestamp, CanOkPckt_buffer)
                         ' The third byte of the reply must equal the written value plus 128, which
-                        ' is 144 for 16, to select message 76. Any other byte selects 77. The read
-                        ' must leave at least three bytes in the buffer, or this line throws.
-                        If CanOkPckt_buffer(2) = DataValuetoIWrite + 128 Then
+                        ' is 144 for 16, to select message 76. Any other byte selects 77, as does
+                        ' a reply of fewer than three bytes.
+                        If CanOkPckt_buffer IsNot Nothing AndAlso CanOkPckt_buffer.Length > 2 AndAlso CanOkPckt_buffer(2) = DataValuetoIWrite + 128 Then
                             If DaLineaDiComando Then
                             Else
                                 Filtered_Gestione_MsgBox(owner, _commonMenu, _commonMenu, DialogTitle, MsgBoxStyle.OkOnly, 76, Nothing)
@@ -265,7 +265,7 @@ Partial Public Class Programming
             If _pseudoProgrammerProcess IsNot Nothing Then
                 Try
                     ' A running process gets the message posted to its main window and up to 1000
-                    ' ms to exit while messages are pumped. It is then killed. Exceptions are
+                    ' ms to exit while messages are pumped. It is then killed if still running. Exceptions are
                     ' swallowed, so the forms below are still handled.
                     If Not _pseudoProgrammerProcess.HasExited() Then
 
@@ -276,7 +276,7 @@ Partial Public Class Programming
                             Application.DoEvents()
                         Loop Until _pseudoProgrammerProcess.HasExited Or My.Computer.Clock.TickCount - ticks > 1000
 
-                        _pseudoProgrammerProcess.Kill()
+                        If Not _pseudoProgrammerProcess.HasExited Then _pseudoProgrammerProcess.Kill()
 
                     End If
 
