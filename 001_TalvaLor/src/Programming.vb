@@ -176,7 +176,7 @@ Partial Public Class Programming
 
                                 If StringaNonNull(Riga_Mappa_ECU_selezionata, "ExtApp_FileName") <> "" Then
                                     ExternalApplication = TranslatedFileName(Riga_Mappa_ECU_selezionata("ExtApp_FileName"))
-                                    ExternalApplication_Parameters = Riga_Mappa_ECU_selezionata("ExtApp_Parameters")
+                                    ExternalApplication_Parameters = StringaNonNull(Riga_Mappa_ECU_selezionata, "ExtApp_Parameters")
                                     ' {d} in the parameters is replaced with the full path of the
                                     ' target device file.
                                     ExternalApplication_Parameters = Replace(ExternalApplication_Parameters, "{d}", NomeCompletoFileDeviceTarget)
@@ -243,7 +243,7 @@ Partial Public Class Programming
 
                             If StringaNonNull(Riga_Mappa_ECU_selezionata, "ExtApp_FileName") <> "" Then
                                 ExternalApplication = TranslatedFileName(Riga_Mappa_ECU_selezionata("ExtApp_FileName"))
-                                ExternalApplication_Parameters = Riga_Mappa_ECU_selezionata("ExtApp_Parameters")
+                                ExternalApplication_Parameters = StringaNonNull(Riga_Mappa_ECU_selezionata, "ExtApp_Parameters")
                                 ExternalApplication_Parameters = Replace(ExternalApplication_Parameters, "{d}", NomeCompletoFileDeviceTarget)
 
                             End If
@@ -410,7 +410,11 @@ Partial Public Class Programming
                 ' wParam is CustomBase + 5, so the call from OmniCalibration sends 1205. With
                 ' WM_COPYDATA the receiver must copy the block before SendMessage returns, so pnt
                 ' has to stay valid until this call has returned.
-                SuperSendMessageCopy(hwnd1s, WM_COPYDATA, CustomBase + 5, yy)
+                Try
+                    SuperSendMessageCopy(hwnd1s, WM_COPYDATA, CustomBase + 5, yy)
+                Finally
+                    System.Runtime.InteropServices.Marshal.FreeCoTaskMem(pnt)
+                End Try
 
             End If
 
