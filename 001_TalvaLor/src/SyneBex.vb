@@ -908,13 +908,16 @@ fuoriloop:
                 ' BitConverter.GetBytes gives eight bytes, least significant first. The loop
                 ' writes the low NByteTotali of them, most significant first, from buffer(1)
                 ' onward. For valore 0x1234 and 2 bytes, buffer(1) = 0x12 and buffer(2) = 0x34.
-                ' This order does not follow the device's LSBMSB setting.
+                ' For an LSBMSB device the bytes are then reversed, least significant first.
                 Dim varappoggio() As Byte = BitConverter.GetBytes(valore)
 
                 'copio il dato nel buffer
                 For i = NByteTotali - 1 To 0 Step -1
                     buffer(NByteTotali - i) = varappoggio(i)
                 Next i
+                If DevIDVAR(DeviceName).LSBMSB Then
+                    Array.Reverse(buffer, 1, NByteTotali)
+                End If
                 If Me.log_is_enabled Then
                     Me.LOGFunctionCall("ecbObj_Set1_8BytesArrayToRealAddress", New Object() {DevIDVAR(DeviceName).AskBaseCANId_Application_IDEFI, CUInt(IndRealeStr.ReadOnlyAddressValue), buffer(1), CByte(NByteTotali), DevIDVAR(DeviceName).CpVersion})
                 End If
@@ -2842,7 +2845,7 @@ Download_From_ECU_Memory_bytes_error:
         Dim pqy As Short
         For pqy = 0 To tottabelledalleggere - 1
             ' Reading data
-            If (SCO_ReadCAN_versioni(on_line_mode, DeviceName, StartAddress, FrameSize, twobytesstring, lecture) < 0) Then ' ERROR
+            If (SCO_ReadCAN_versioni(on_line_mode, DeviceName, StartAddress, FrameSize, twobytesstring, lecture) <= 0) Then ' ERROR
                 Return (False)
             End If
 
@@ -2858,7 +2861,7 @@ Download_From_ECU_Memory_bytes_error:
         Next pqy
 
         If tottoilresto > 0 Then
-            If (SCO_ReadCAN_versioni(on_line_mode, DeviceName, StartAddress, tottoilresto, twobytesstring, lecture) < 0) Then
+            If (SCO_ReadCAN_versioni(on_line_mode, DeviceName, StartAddress, tottoilresto, twobytesstring, lecture) <= 0) Then
                 Return (False)
             End If
             ' Combining tail
@@ -3272,9 +3275,10 @@ Download_From_ECU_Memory_bytes_error:
     ''' </summary>
     Public Function Get_XA_AMMStartAddress(on_line_mode As Boolean, DeviceName As String, Riga As DataRow, StartAddressField As String) As AddressS
         Dim r_address As New AddressS
-        Dim risultatoS As String = CStr(Riga.Item(StartAddressField))
+        Dim risultatoS As String = ""
 
         If Riga.Table.Columns.Contains(StartAddressField) Then
+            risultatoS = CStr(Riga.Item(StartAddressField))
 
             ' estraggo il contenuto della stringa contenuta dentro v()
             Dim bc As String = ""
@@ -3810,7 +3814,7 @@ Download_From_ECU_Memory_bytes_error:
                 Dim setsettX As Boolean = True
                 ' An ETHERNET configuration repeated within 2000 ms of the last successful one is
                 ' skipped and reported as success, with both outputs set to 1.
-                If ((sorgentelinea = 4) AndAlso ((Environment.TickCount - pippo2) < 2000)) Then setsettX = False
+                If ((sorgentelinea = 4) AndAlso (((CLng(Environment.TickCount) - pippo2) And &HFFFFFFFFL) < 2000)) Then setsettX = False
 
                 If setsettX Then
                     If Me.log_is_enabled Then
@@ -3934,7 +3938,7 @@ Download_From_ECU_Memory_bytes_error:
                 End If
 
                 Dim setsettX As Boolean = True
-                If ((sorgentelinea = 4) AndAlso ((Environment.TickCount - pippo2) < 2000)) Then setsettX = False
+                If ((sorgentelinea = 4) AndAlso (((CLng(Environment.TickCount) - pippo2) And &HFFFFFFFFL) < 2000)) Then setsettX = False
                 If setsettX Then
                     risaf = ecbObj_setCommIntefaceSettingsWithExtID(BaseCANIdactualvalue, MyMask, baudrateactualvalue, BaudrateChanged, sorgentelinea, LineSet, use_extended_CAN_Id_MS18BITS, Extended_CAN_Id_MS18BITS)
                     If (risaf = 1) AndAlso (sorgentelinea = 4) Then
