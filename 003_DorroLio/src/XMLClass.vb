@@ -89,6 +89,9 @@ Public Class XMLClass
                     ReDim Preserve buffer_clear("ENCRYPTED by EFILibCrypt.dll".Length - 1) 'codificato
                     fs.Read(buffer_clear, 0, "ENCRYPTED by EFILibCrypt.dll".Length)
                     my_string = System.Text.Encoding.UTF8.GetString(buffer_clear)
+                Else
+                    ReDim Preserve buffer_clear(CInt(fs.Length) - 1)
+                    fs.Read(buffer_clear, 0, CInt(fs.Length))
                 End If
             Catch ex As Exception
                 com.SuperDebugPrint("catch: " & ex.Message)
@@ -99,6 +102,12 @@ Public Class XMLClass
                 EncryptedFileFlag = True
             Else
                 If buffer_clear.Length < 4 Then
+                    Try
+                        fs.Close()
+                    Catch ex As Exception
+                        com.SuperDebugPrint("catch: " & ex.Message)
+                        ecu.InstantErrorLog("Device XML read - can't close stream:" & XMLFIleName, True)
+                    End Try
                     Return False
                 Else
                     Dim tempchar As Byte
@@ -656,6 +665,13 @@ Public Class XMLClass
                 End Try
 
                 Return True
+            Else
+                Try
+                    fs.Close()
+                Catch ex As Exception
+                    com.SuperDebugPrint("catch: " & ex.Message)
+                    ecu.InstantErrorLog("Device XML read - can't close stream:" & filename, True)
+                End Try
             End If
         End If
         Return False
@@ -710,7 +726,13 @@ Public Class XMLClass
             fs.Close()
             done = True
         Catch ex As Exception
-
+            com.SuperDebugPrint("catch: " & ex.Message)
+            ecu.InstantErrorLog("Common XML write - Can't write db:" & Filename, True)
+            Try
+                fs.Close()
+            Catch ex1 As Exception
+                com.SuperDebugPrint("catch: " & ex1.Message)
+            End Try
         End Try
         Return done
     End Function
@@ -748,6 +770,8 @@ Public Class XMLClass
         ' The parameters indicate a range 
         ' of bytes that should be denied
         ' other processes.
+        Dim buffer_clear() As Byte
+        Try
         fs.Lock(0, 1)
 
         Dim tw As XmlTextWriter = New XmlTextWriter(fs, System.Text.Encoding.GetEncoding(1252))
@@ -824,8 +848,9 @@ Public Class XMLClass
             End If
         End If
 
+        tw.Flush()
         fs.Position = 0
-        Dim buffer_clear(CInt(fs.Length) - 1) As Byte
+        ReDim buffer_clear(CInt(fs.Length) - 1)
         fs.Read(buffer_clear, 0, CInt(fs.Length))
         Call crc16(buffer_clear(0), buffer_clear.Length, checksum_b1_value, checksum_b2_value)
 
@@ -838,6 +863,16 @@ Public Class XMLClass
         fs.Unlock(0, 1)
         tw.Close()
         fs.Close()
+        Catch ex As Exception
+            com.SuperDebugPrint("catch: " & ex.Message)
+            ecu.InstantErrorLog("Device XML write - Can't write db:" & XMLfilename, True)
+            Try
+                fs.Close()
+            Catch ex1 As Exception
+                com.SuperDebugPrint("catch: " & ex1.Message)
+            End Try
+            Return False
+        End Try
 
         If aPav <> "" Then
             Call ecs.ProtectedFile_initialize()
@@ -872,6 +907,7 @@ Public Class XMLClass
             If ECTCommObj.RisultatoLetturaAutorizzazioni = False Then
                 ci_sono_init_in_corso = True
                 If Not AttivaComunicazione(ECTCommObj) Then
+                    DisattivaComunicazione(ECTCommObj)
                     Exit Sub
                 End If
             End If
