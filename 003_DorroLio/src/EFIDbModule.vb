@@ -1008,8 +1008,8 @@ fatal:
         Dim EndAddressRiga As ULong
 
         ' struttura dati riga
-        Dim Righe(buf.Length - 1) As RigaType
-        ' Righe holds one slot per input byte, and the unused slots are cut off before writing. An
+        Dim Righe(2 * buf.Length - 1) As RigaType
+        ' Righe holds two slots per input byte, and the unused slots are cut off before writing. An
         ' empty image gives only the end-of-file record.
         Dim countRecord As Integer
         Dim BufferRiga(15) As Byte
@@ -1050,7 +1050,9 @@ fatal:
                     ' se cambio pagina e le precedenti righe sono incomplete allora le completo
                     If contaByte > 0 Then
                         CreaRiga(Righe, countRecord, contaByte, BufferRiga, IniAddressRiga, EndAddressRiga)
-
+                        BufferRiga(0) = buf(addressBuf)
+                        contaByte = 0
+                        IniAddressRiga = startAddress + CULng(addressBuf)
                     End If
 
                     ' aggiunge record di layer superiore
