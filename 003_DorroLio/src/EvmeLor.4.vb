@@ -1,5 +1,6 @@
 Imports System.IO
 Imports System.Windows.Forms
+Imports System.Text.RegularExpressions
 Imports RemoteDeviceManagementInterface
 Imports CalneZa
 Imports CalneZa.CommonModuleAC
@@ -55,8 +56,8 @@ Partial Public Class EvmeLor
         If Not MyMultiID = "" Then
             If GetDevice_MultiDevice(idx) Then
                 ' Vediamo se il device identificato dalla chiave Multi è nei multi pieni (in modo da prendere l'id specifico e non quello generico; non deve mai capitare che anche un dispositivo senza multi pieni abbia l'ID specifico, ma meglio gestire il caso)
-                IdArray = GetDevice_ToEcu_App_CANK_Applied_Id_MultiDevice(idx).ToUpper.Trim().Split()
-                ValueArray = GetDevice_App_CANK_Applied_Id_MultiDevice(idx).ToUpper.Trim().Split()
+                IdArray = Regex.Split(GetDevice_ToEcu_App_CANK_Applied_Id_MultiDevice(idx).ToUpper.Trim(), "\s+")
+                ValueArray = Regex.Split(GetDevice_App_CANK_Applied_Id_MultiDevice(idx).ToUpper.Trim(), "\s+")
                 For imulti = 0 To IdArray.Length - 1
                     If IdArray(imulti) = MyMultiID Then
                         ' The loop does not stop on a match, so if the same multi id appears
@@ -111,9 +112,9 @@ Partial Public Class EvmeLor
         Dim i As Integer
         IdIsExtended = StringaNonNull(DevicesDataSet.Tables("Devices").Rows(IndiceDevice), "App_Extended_CAN_Id_Flag")
         MylineString = StringaNonNull(DevicesDataSet.Tables("Devices").Rows(IndiceDevice), "Line")
-        ' The base id comes first, then the multi ids. Split with no arguments breaks on
-        ' whitespace, so there is one entry per token and index 0 holds the base id's token.
-        ToEcu_Apps = (StringaNonNull(DevicesDataSet.Tables("Devices").Rows(IndiceDevice), "ToEcu_App_CAN_Id").Trim() & " " & StringaNonNull(DevicesDataSet.Tables("Devices").Rows(IndiceDevice), "ToEcu_App_CAN_Id_MultiDevice").Trim()).Split()
+        ' The base id comes first, then the multi ids. Each run of whitespace separates two
+        ' tokens, so there is one entry per token and index 0 holds the base id's token.
+        ToEcu_Apps = Regex.Split((StringaNonNull(DevicesDataSet.Tables("Devices").Rows(IndiceDevice), "ToEcu_App_CAN_Id").Trim() & " " & StringaNonNull(DevicesDataSet.Tables("Devices").Rows(IndiceDevice), "ToEcu_App_CAN_Id_MultiDevice").Trim()).TrimEnd(), "\s+")
         ReDim ToEcu_App(-1)
         ' There is one result per token, in the same order as ToEcu_Apps.
         ReDim Preserve ToEcu_App(ToEcu_Apps.Length - 1)
@@ -145,11 +146,10 @@ Partial Public Class EvmeLor
                     ' OK ID NON ESTESO
                     CANK_ToEcu_ID = ToEcuAppi
                 End If
-                ' The slash is floating-point division, so the Integer result is rounded, not
-                ' truncated, and halves go to the even number. An id of 2021 gives 252.625 and
-                ' returns 253, and 2020 gives 252.5 and returns 252. K-LINE ids skip this
+                ' The backslash is integer division, so the Integer result is truncated. An id
+                ' of 2021 returns 252, and 2020 also returns 252. K-LINE ids skip this
                 ' division and come back unchanged.
-                ResolveEcuCanId = CANK_ToEcu_ID / 8
+                ResolveEcuCanId = CANK_ToEcu_ID \ 8
         End Select
     End Function
 
@@ -508,10 +508,10 @@ Partial Public Class EvmeLor
 
             ' aggiorna la lista dispositivi se c'è stato un cambiamento nei bit di criptazione (potrebbe avvenire quando si carica un file criptato che un precedente utente ha erroneamente salvato come non criptato, o viceversa)
             aa = System.Environment.TickCount
-            ' The flags can come from the cache, the server or the local file. Any difference
-            ' from the device list rewrites that row and saves the list. Both flags were set
+            ' The flags can come from the cache, the server or the local file. After a successful
+            ' load, any difference from the device list rewrites that row and saves the list. Both flags were set
             ' to False above, so only the load path can make them True.
-            If DeviceIsEncryptedFlag <> DeviceIsEncrypted Or DeviceIsPPFlag <> DICP Then
+            If localmyreadxml_device_success AndAlso (DeviceIsEncryptedFlag <> DeviceIsEncrypted Or DeviceIsPPFlag <> DICP) Then
                 Dim ContatoreDevice As Integer
                 ContatoreDevice = GetDevice_Index(XMLFileName)
                 SetDeviceIsEncrypted(ContatoreDevice, DeviceIsEncryptedFlag, DeviceIsPPFlag)
