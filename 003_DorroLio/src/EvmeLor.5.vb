@@ -2,6 +2,7 @@ Imports RemoteDeviceManagementInterface
 Imports CalneZa
 Imports System.IO
 Imports System.Windows.Forms
+Imports System.Text.RegularExpressions
 Namespace Global.DorroLio
 
 Partial Public Class EvmeLor
@@ -210,10 +211,10 @@ Partial Public Class EvmeLor
 
             ' Rows with ChildrenCount > 0 are copied unchanged, so they are never expanded twice.
             If multidevice And childrencount <= 0 Then 'con >0 torna lui e non si cambia niente
-                ' Split() with no arguments splits on whitespace; an empty list still gives one
+                ' Each run of whitespace separates two ids; an empty list still gives one
                 ' empty element, so one row with a bare "#" name is produced.
-                Dim el = CStr(originalDt.Rows(ri)("ToEcu_App_CAN_Id_MultiDevice")).Trim.Split()
-                Dim app = CStr(originalDt.Rows(ri)("App_CAN_Id_MultiDevice")).Trim.Split()
+                Dim el = Regex.Split(CStr(originalDt.Rows(ri)("ToEcu_App_CAN_Id_MultiDevice")).Trim, "\s+")
+                Dim app = Regex.Split(CStr(originalDt.Rows(ri)("App_CAN_Id_MultiDevice")).Trim, "\s+")
 
                 Dim elements = el.ToList
                 Dim appelements = app.ToList
