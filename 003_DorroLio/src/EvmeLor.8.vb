@@ -58,13 +58,17 @@ Partial Public Class EvmeLor
         If devdataset.Tables(TMPDB).Columns.Contains("BitRate") Then
             ' Row 0 is read before the column is removed, because Remove drops the stored value.
             ' The column is then re-added through AggiungiCampo with size 4 and the value put
-            ' back. A Short column holds at most 32767. This needs at least one row.
+            ' back. A Short column holds at most 32767. An empty table only changes the column.
             If devdataset.Tables(TMPDB).Columns("BitRate").DataType Is GetType(Short) Then
                 Dim curval As Integer
-                curval = devdataset.Tables(TMPDB).Rows(0)("BitRate")
+                If devdataset.Tables(TMPDB).Rows.Count > 0 Then
+                    curval = devdataset.Tables(TMPDB).Rows(0)("BitRate")
+                End If
                 devdataset.Tables(TMPDB).Columns.Remove("BitRate")
                 devdataset.Tables(TMPDB).Columns.Add(AggiungiCampo("BitRate", 4, Nothing))
-                devdataset.Tables(TMPDB).Rows(0)("BitRate") = curval
+                If devdataset.Tables(TMPDB).Rows.Count > 0 Then
+                    devdataset.Tables(TMPDB).Rows(0)("BitRate") = curval
+                End If
 
                 modified = True
             End If
@@ -73,10 +77,14 @@ Partial Public Class EvmeLor
         If devdataset.Tables(TMPDB).Columns.Contains("BitRate_Kernel") Then
             If devdataset.Tables(TMPDB).Columns("BitRate_Kernel").DataType Is GetType(Short) Then
                 Dim curval As Integer
-                curval = devdataset.Tables(TMPDB).Rows(0)("BitRate_Kernel")
+                If devdataset.Tables(TMPDB).Rows.Count > 0 Then
+                    curval = devdataset.Tables(TMPDB).Rows(0)("BitRate_Kernel")
+                End If
                 devdataset.Tables(TMPDB).Columns.Remove("BitRate_Kernel")
                 devdataset.Tables(TMPDB).Columns.Add(AggiungiCampo("BitRate_Kernel", 4, Nothing))
-                devdataset.Tables(TMPDB).Rows(0)("BitRate_Kernel") = curval
+                If devdataset.Tables(TMPDB).Rows.Count > 0 Then
+                    devdataset.Tables(TMPDB).Rows(0)("BitRate_Kernel") = curval
+                End If
 
                 modified = True
             End If
@@ -125,10 +133,14 @@ Partial Public Class EvmeLor
                 'se è SHORT lo trasformiamo in INT
                 If devdataset.Tables(TMPDB).Columns("Applied_BitRate").DataType Is GetType(Short) Then
                     Dim curval As Integer
-                    curval = devdataset.Tables(TMPDB).Rows(0)("Applied_BitRate")
+                    If devdataset.Tables(TMPDB).Rows.Count > 0 Then
+                        curval = devdataset.Tables(TMPDB).Rows(0)("Applied_BitRate")
+                    End If
                     devdataset.Tables(TMPDB).Columns.Remove("Applied_BitRate")
                     devdataset.Tables(TMPDB).Columns.Add(AggiungiCampo("Applied_BitRate", 4, Nothing))
-                    devdataset.Tables(TMPDB).Rows(0)("Applied_BitRate") = curval
+                    If devdataset.Tables(TMPDB).Rows.Count > 0 Then
+                        devdataset.Tables(TMPDB).Rows(0)("Applied_BitRate") = curval
+                    End If
 
                 End If
 
@@ -141,10 +153,14 @@ Partial Public Class EvmeLor
                 'se è SHORT lo trasformiamo in INT
                 If devdataset.Tables(TMPDB).Columns("Applied_BitRate_Kernel").DataType Is GetType(Short) Then
                     Dim curval As Integer
-                    curval = devdataset.Tables(TMPDB).Rows(0)("Applied_BitRate_Kernel")
+                    If devdataset.Tables(TMPDB).Rows.Count > 0 Then
+                        curval = devdataset.Tables(TMPDB).Rows(0)("Applied_BitRate_Kernel")
+                    End If
                     devdataset.Tables(TMPDB).Columns.Remove("Applied_BitRate_Kernel")
                     devdataset.Tables(TMPDB).Columns.Add(AggiungiCampo("Applied_BitRate_Kernel", 4, Nothing))
-                    devdataset.Tables(TMPDB).Rows(0)("Applied_BitRate_Kernel") = curval
+                    If devdataset.Tables(TMPDB).Rows.Count > 0 Then
+                        devdataset.Tables(TMPDB).Rows(0)("Applied_BitRate_Kernel") = curval
+                    End If
 
                 End If
             End If
