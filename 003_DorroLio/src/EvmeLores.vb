@@ -49,9 +49,7 @@ Partial Public Class EvmeLor : Implements IDisposable
         Dim ValueColumn = New AdvancedDataGridView.TreeGridColumn()
         ValueColumn.Name = "ValueColumn"
         ValueColumn.HeaderText = Stringa_Nome
-        Using myvalue = ValueColumn
-            listadevice.Columns.Add(myvalue)
-        End Using
+        listadevice.Columns.Add(ValueColumn)
         ' Width stays at None while rows are added. The AutoSize settings at the end of the method
         ' apply once the filtered rows are in place.
         listadevice.Columns("ValueColumn").AutoSizeMode = DataGridViewAutoSizeColumnMode.None
@@ -487,6 +485,7 @@ fine5:
 
 
         Dim MyDataSet As DataSet = New DataSet
+        Try
         MyDataSet.DataSetName = NomeSenzaExtDdb
         Dim ElencoTabelleDaIgnorare() As String = {}
         EFIDbModule.CaricaDatabaseTestoInDataSet(MyEFi2, ElencoTabelleDaIgnorare, MyDataSet)
@@ -623,8 +622,10 @@ fine5:
         Else
             MsgBox("DDB is corrupted or incomplete." & vbNewLine & "Can't be converted to XML:" & NomeCompletoXML, MsgBoxStyle.Exclamation, "")
         End If
-        MyDataSet.Dispose()
-        MyEFi2.Dispose()
+        Finally
+            MyDataSet.Dispose()
+            MyEFi2.Dispose()
+        End Try
         ' Returns True on every path that does not throw, including the incomplete-DDB branch.
         Return True
 
