@@ -169,8 +169,8 @@ Public Module ZenbeDor
 #Region "rec resp"
     ''' <summary>
     ''' Abs_Address is not reset and is only written for numeric entries, so for empty, "*" and
-    ''' "+" entries it keeps the caller's value. Only an empty entry, a lone "*" or "+", or a
-    ''' bare "0x" returns False.
+    ''' "+" entries it keeps the caller's value. Only an empty entry, a lone "*" or "+", a
+    ''' bare "0x", or hex or decimal text that can't be converted returns False.
     ''' </summary>
     Public Function GetOfflineAddressFromContent(ByVal elfOriented As Boolean, ByVal Contenutoxa As String, ByRef StOElfName As String, ByRef Abs_Address As ULong, Optional ByRef File_Address As Long = -1) As Boolean
         StOElfName = ""
@@ -209,20 +209,22 @@ Public Module ZenbeDor
                         End If
                         Try
                             ' Hex text that can't be converted, such as "0xZZ", gives 0 and
-                            ' still returns True.
+                            ' returns False.
                             Abs_Address = CULng("&h" & Right(Contenutoxa, Len(Contenutoxa) - 2))
                         Catch
                             Abs_Address = 0
+                            Return False
                         End Try
                     Else
                         'decimale
-                        If Trim(Str(CLng(Val(Contenutoxa)))) = Contenutoxa Then
-                            Try
+                        Try
+                            If Trim(Str(CLng(Val(Contenutoxa)))) = Contenutoxa Then
                                 Abs_Address = CULng(Val(Contenutoxa))
-                            Catch
-                                Abs_Address = 0
-                            End Try
-                        End If
+                            End If
+                        Catch
+                            Abs_Address = 0
+                            Return False
+                        End Try
                     End If
                 Else
                     StOElfName = Contenutoxa
@@ -239,8 +241,8 @@ Public Module ZenbeDor
 
     ''' <summary>
     ''' Works like GetOfflineAddressFromContent but has no "+" case: "+5" becomes a symbol name.
-    ''' Here bad hex returns False, while a decimal that fails the round trip leaves Value at 0
-    ''' and returns True.
+    ''' Here bad hex or a decimal out of the Long range returns False, while a decimal that fails
+    ''' the round trip leaves Value at 0 and returns True.
     ''' </summary>
     Public Function GetOfflineValueFromContent(ByVal Contenutoxa As String, ByRef StOElfName As String, ByRef Value As Long) As Boolean
         StOElfName = ""
@@ -278,14 +280,14 @@ Public Module ZenbeDor
                         End Try
                     Else
                         'decimale
-                        If Trim(Str(CLng(Val(Contenutoxa)))) = Contenutoxa Then
-                            Try
+                        Try
+                            If Trim(Str(CLng(Val(Contenutoxa)))) = Contenutoxa Then
                                 Value = CLng(Val(Contenutoxa))
-                            Catch
-                                Value = 0
-                                Return False
-                            End Try
-                        End If
+                            End If
+                        Catch
+                            Value = 0
+                            Return False
+                        End Try
                     End If
                 Else
                     StOElfName = Contenutoxa
