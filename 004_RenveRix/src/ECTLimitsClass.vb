@@ -81,6 +81,7 @@ Public Class ECTLimitsClass : Implements IDisposable
         ECTDevicesXMLClassObj.ricavaInsiemi_download_upload_editable_exportable(rowsCommonMenuTable, Base.DescriptorCategory, _
                                                                                 rowsCompleteMenuTable_ON_LINE, rowsCompleteMenuTable_OFF_LINE, rowsCompleteMenuTable_editable, rowsCompleteMenuTable_exportable)
 
+        If rowsCompleteMenuTable_editable.Length = 0 Then Return False
         Base.IndirizzoAssolutoInizioTab1 = ECTCommObj.Get_XA_AMMStartAddress(True, device_filename_base, rowsCompleteMenuTable_editable(0), "XA_AMMStartAddress")
 
         If Base.IndirizzoAssolutoInizioTab1.IsOK() = False Then Return False
@@ -481,13 +482,14 @@ Public Class ECTLimitsClass : Implements IDisposable
                             End If
                     End Select
                 Next
+                leggi_limiti_on_line = True
 
             End If
 
         End If
 
         newdb.Dispose()
-        Return True
+        Return leggi_limiti_on_line
 
     End Function
 
