@@ -23,12 +23,13 @@ Public Class ECTServerNode
         ' The ping result is discarded and exceptions are swallowed, so the communication object
         ' is created whether or not the node answers within 500 ms.
         Try
-            Dim testPing = New System.Net.NetworkInformation.Ping
-            Dim ris = testPing.Send(ip, 500).Status
+            Using testPing = New System.Net.NetworkInformation.Ping
+                Dim ris = testPing.Send(ip, 500).Status
+            End Using
         Catch
 
         End Try
-        ECTCommObj = New SyneBex(ip, False, debugfile)
+        ECTCommObj = New SyneBex(ip, senzalista, debugfile)
     End Sub
 
     Public ECTCommObj As SyneBex
