@@ -56,10 +56,10 @@ Partial Public Class EvmeLor
                 Else
                     ' The read failed and error_create stayed False. The file is copied to a
                     ' timestamped .log beside it and deleted, so the rebuild starts from an empty
-                    ' list. Slash, dot and space in the current time text become underscores in
+                    ' list. Slash, dot, space and colon in the current time text become underscores in
                     ' the backup name.
                     If Not error_create Then
-                        File.Copy(DevicesFileName, devdir & "Devices_XML_" & Replace(Replace(Replace(Now.ToString, "/", "_"), ".", "_"), " ", "_") & ".log")
+                        File.Copy(DevicesFileName, devdir & "Devices_XML_" & Replace(Replace(Replace(Replace(Now.ToString, "/", "_"), ".", "_"), " ", "_"), ":", "_") & ".log")
                         Try
                             File.Delete(DevicesFileName)
                         Catch ex As Exception
