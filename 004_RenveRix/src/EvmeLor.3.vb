@@ -313,7 +313,7 @@ Partial Public Class EvmeLor
     Public Function GetDevice_MainIndex(ByVal NomeFile As String) As Integer
         Dim BaseFN As String = UCase(GetFileWithoutExt(NomeFile))
         Dim NameParts() As String = Split(BaseFN, ".")
-        If NameParts.Length > 1 AndAlso NameParts(0).Length > 0 And NameParts(1).Length > 0 Then
+        If NameParts.Length > 1 AndAlso NameParts(0).Length > 0 AndAlso NameParts(1).Length > 0 Then
             BaseFN = NameParts(0).ToUpper
         End If
 
@@ -352,7 +352,7 @@ Partial Public Class EvmeLor
         If BaseFN <> "" Then
             Dim BaseDeviceName As String = BaseFN
             Dim NameParts() As String = Split(BaseFN, ".")
-            If NameParts.Length > 1 AndAlso NameParts(0).Length > 0 And NameParts(1).Length > 0 Then
+            If NameParts.Length > 1 AndAlso NameParts(0).Length > 0 AndAlso NameParts(1).Length > 0 Then
                 BaseDeviceName = NameParts(0).ToUpper
             End If
 
