@@ -405,7 +405,7 @@ Partial Public Class EvmeLor
         ' The device list records whether the device is encrypted and protected. If the file just
         ' read says otherwise, the list is corrected and saved, so the next read expects the right
         ' flags.
-        If DeviceIsEncryptedFlag <> DeviceIsEncrypted Or DeviceIsPPFlag <> DICP Then
+        If RitornoFunzione AndAlso (DeviceIsEncryptedFlag <> DeviceIsEncrypted Or DeviceIsPPFlag <> DICP) Then
             SetDeviceIsEncrypted(IndiceDevice, DeviceIsEncryptedFlag, DeviceIsPPFlag)
             reassigncrc = True
         End If
