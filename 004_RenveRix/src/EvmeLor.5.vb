@@ -226,7 +226,7 @@ Partial Public Class EvmeLor
             ' Standalone devices (ChildrenCount 0) show DeviceName and children show the ELFName
             ' field. Fathers with children take the Else branch and get only a name and blank
             ' images, with no description.
-            If ChildrenCount = 0 Or (ChildrenCount < 0 And Not CBool(DevicesDataSet.Tables("Devices").Rows(Count)("Unsupported"))) Then
+            If ChildrenCount = 0 Or (ChildrenCount < 0 And Not OnlyFathers And Not CBool(DevicesDataSet.Tables("Devices").Rows(Count)("Unsupported"))) Then
                 If ChildrenCount = 0 Then
                     CurrentFather.Cells(listadevice.Columns("ValueColumn").Index).Value = StringaNonNull(DevicesDataSet.Tables("Devices").Rows(Count), "DeviceName")
                 Else
