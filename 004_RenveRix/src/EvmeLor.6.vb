@@ -19,6 +19,7 @@ Partial Public Class EvmeLor
         Dim EstDDB As String = ""
         CalneZa.FileModule.dividi_nome_file(NomeCompletoDDB, PathDDB, NomeDDB, EstDDB)
         ELVENODbModule.ELVENODbOpen(MyElvenoBase, NomeCompletoDDB, dbOpenFlag, "", False, False)
+        Try
         Dim dsDataSetXMLComplessivo As New DataSet()
         dsDataSetXMLComplessivo.DataSetName = NomeDDB
         Dim tablelist() As String = {}
@@ -124,7 +125,9 @@ Partial Public Class EvmeLor
             MsgBox("DDB is corrupted or incomplete." & vbCrLf & "Can't be converted to XML:" & NomeCompletoXML, MsgBoxStyle.Exclamation, "")
         End If
         dsDataSetXMLComplessivo.Dispose()
+        Finally
         MyElvenoBase.Dispose()
+        End Try
         Return True
     End Function
 
@@ -229,12 +232,12 @@ Partial Public Class EvmeLor
 
     Public Sub SpostaFileInBreauyMirrorInSottoCartelle(ByVal MyRemotableInterface As RemotableInterfaceLib.RemoteDeviceManagementInterface, ByVal direBeautyMirror As String, Optional ByVal progressolocale As BarForm = Nothing)
         Dim tmp = IO.Directory.GetFiles(direBeautyMirror, "*.XML")
-        ' maiunverude is not reset for each file, so a file with no Version rows is filed under
-        ' whatever version the previous iteration left in it.
+        ' A file with no Version rows is filed under 0.0, as a device written without one is.
         Dim maiunverude As VersionModule.MyVersion
         For f As Integer = 0 To tmp.Length - 1
             Dim fil = tmp(f)
             Dim dst As New DataSet
+            maiunverude = Nothing
 
             Dim filevalido As Boolean = False
             Try
