@@ -174,7 +174,7 @@ Partial Public Class EvmeLor
                     If CalneZa.StringModule.StringaNonNull(x, "XA_LearnStartAddress") <> "" Then
                         nr("LearnProg") = True
                     End If
-                    If CStr(x("XA_EnableAddress")) <> "" Then
+                    If CalneZa.StringModule.StringaNonNull(x, "XA_EnableAddress") <> "" Then
                         nr("LearnEnable") = True
                     End If
                 Next
