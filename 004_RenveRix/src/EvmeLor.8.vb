@@ -53,7 +53,8 @@ Partial Public Class EvmeLor
             ' The value must be read before the column is removed, because removing a column drops
             ' its value from every row. Only row 0 is carried over, since the table is treated as
             ' holding a single row.
-            Dim TEMP_BITRATE As Integer = CInt(devdataset.Tables("CommunicationLineSettings").Rows(0)("BitRate"))
+            Dim TEMP_BITRATE As Integer = 0
+            If devdataset.Tables("CommunicationLineSettings").Rows.Count > 0 Then TEMP_BITRATE = CInt(devdataset.Tables("CommunicationLineSettings").Rows(0)("BitRate"))
 
             ' se il valore di BitRate è stato definito a 16 bit, CI SONO PROBLEMI!
             ' niente paura, rimediamo...
@@ -61,13 +62,14 @@ Partial Public Class EvmeLor
             devdataset.Tables("CommunicationLineSettings").Columns.Remove("BitRate")
             ' la creiamo di nuovo a 32 bit
             devdataset.Tables("CommunicationLineSettings").Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("BitRate", 4))
-            devdataset.Tables("CommunicationLineSettings").Rows(0)("BitRate") = TEMP_BITRATE
+            If devdataset.Tables("CommunicationLineSettings").Rows.Count > 0 Then devdataset.Tables("CommunicationLineSettings").Rows(0)("BitRate") = TEMP_BITRATE
             modified = True
         End If
 
         If devdataset.Tables("CommunicationLineSettings").Columns.Contains("BitRate_Kernel") AndAlso _
             devdataset.Tables("CommunicationLineSettings").Columns("BitRate_Kernel").DataType Is GetType(Int16) Then
-            Dim TEMP_BITRATE As Integer = CInt(devdataset.Tables("CommunicationLineSettings").Rows(0)("BitRate_Kernel"))
+            Dim TEMP_BITRATE As Integer = 0
+            If devdataset.Tables("CommunicationLineSettings").Rows.Count > 0 Then TEMP_BITRATE = CInt(devdataset.Tables("CommunicationLineSettings").Rows(0)("BitRate_Kernel"))
             ' se il valore di BitRate è stato definito a 16 bit, CI SONO PROBLEMI!
             ' niente paura, rimediamo...
 
@@ -75,7 +77,7 @@ Partial Public Class EvmeLor
             devdataset.Tables("CommunicationLineSettings").Columns.Remove("BitRate_Kernel")
             ' la creiamo di nuovo a 32 bit
             devdataset.Tables("CommunicationLineSettings").Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("BitRate_Kernel", 4))
-            devdataset.Tables("CommunicationLineSettings").Rows(0)("BitRate_Kernel") = TEMP_BITRATE
+            If devdataset.Tables("CommunicationLineSettings").Rows.Count > 0 Then devdataset.Tables("CommunicationLineSettings").Rows(0)("BitRate_Kernel") = TEMP_BITRATE
             modified = True
         End If
 
@@ -114,26 +116,28 @@ Partial Public Class EvmeLor
             If Not devdataset.Tables("CommunicationLineSettings").Columns.Contains("Applied_BitRate") Then
                 devdataset.Tables("CommunicationLineSettings").Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("Applied_BitRate", 4))
             ElseIf devdataset.Tables("CommunicationLineSettings").Columns("Applied_BitRate").DataType Is GetType(Int16) Then
-                Dim TMP_TEMP_BITRATE As Integer = CInt(devdataset.Tables("CommunicationLineSettings").Rows(0)("Applied_BitRate"))
+                Dim TMP_TEMP_BITRATE As Integer = 0
+                If devdataset.Tables("CommunicationLineSettings").Rows.Count > 0 Then TMP_TEMP_BITRATE = CInt(devdataset.Tables("CommunicationLineSettings").Rows(0)("Applied_BitRate"))
                 ' se il valore di BitRate è stato definito a 16 bit, CI SONO PROBLEMI!
                 ' niente paura, rimediamo...
                 ' cancelliamo la colonna
                 devdataset.Tables("CommunicationLineSettings").Columns.Remove("Applied_BitRate")
                 ' la creiamo di nuovo a 32 bit
                 devdataset.Tables("CommunicationLineSettings").Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("Applied_BitRate", 4))
-                devdataset.Tables("CommunicationLineSettings").Rows(0)("Applied_BitRate") = TMP_TEMP_BITRATE
+                If devdataset.Tables("CommunicationLineSettings").Rows.Count > 0 Then devdataset.Tables("CommunicationLineSettings").Rows(0)("Applied_BitRate") = TMP_TEMP_BITRATE
             End If
             If Not devdataset.Tables("CommunicationLineSettings").Columns.Contains("Applied_BitRate_Kernel") Then
                 devdataset.Tables("CommunicationLineSettings").Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("Applied_BitRate_Kernel", 4))
             ElseIf devdataset.Tables("CommunicationLineSettings").Columns("Applied_BitRate_Kernel").DataType Is GetType(Int16) Then
-                Dim TMP_TEMP_BITRATE As Integer = CInt(devdataset.Tables("CommunicationLineSettings").Rows(0)("Applied_BitRate_Kernel"))
+                Dim TMP_TEMP_BITRATE As Integer = 0
+                If devdataset.Tables("CommunicationLineSettings").Rows.Count > 0 Then TMP_TEMP_BITRATE = CInt(devdataset.Tables("CommunicationLineSettings").Rows(0)("Applied_BitRate_Kernel"))
                 ' se il valore di BitRate è stato definito a 16 bit, CI SONO PROBLEMI!
                 ' niente paura, rimediamo...
                 ' cancelliamo la colonna
                 devdataset.Tables("CommunicationLineSettings").Columns.Remove("Applied_BitRate_Kernel")
                 ' la creiamo di nuovo a 32 bit
                 devdataset.Tables("CommunicationLineSettings").Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("Applied_BitRate_Kernel", 4))
-                devdataset.Tables("CommunicationLineSettings").Rows(0)("Applied_BitRate_Kernel") = TMP_TEMP_BITRATE
+                If devdataset.Tables("CommunicationLineSettings").Rows.Count > 0 Then devdataset.Tables("CommunicationLineSettings").Rows(0)("Applied_BitRate_Kernel") = TMP_TEMP_BITRATE
             End If
             '------------------------------------------------------------------------
             CANLineSettingsRow("BitRate") = CStr(BitRate_Application)
