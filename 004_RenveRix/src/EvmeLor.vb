@@ -69,7 +69,7 @@ Partial Public Class EvmeLor
 
                 Dim FileExists As Boolean = False
 
-                Dim MyFileDate As Date
+                Dim MyFileDate As Date = Nothing
 
                 Dim NumeroFile As Integer = 0
 
@@ -87,7 +87,7 @@ Partial Public Class EvmeLor
                 ' absent; MyFileDate then stays at its default Date value.
                 If NumeroFile > 0 Then
                     If File.Exists(MyCompleteFileName) Then
-
+                        MyFileDate = FileDateTime(MyCompleteFileName)
                     End If
                     FileExists = True
 
