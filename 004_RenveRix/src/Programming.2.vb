@@ -177,7 +177,7 @@ Partial Public Class Programming
                         If myTabDevDef.Columns.Contains("ExtApp_FileName") Then
                             If StringModule.StringaNonNull(RowPulita, "ExtApp_FileName") <> "" Then
                                 ExternalApplication = TranslatedFileName(RowPulita("ExtApp_FileName"))
-                                ExternalApplication_Parameters = RowPulita("ExtApp_Parameters")
+                                ExternalApplication_Parameters = StringModule.StringaNonNull(RowPulita, "ExtApp_Parameters")
 
                                 ExternalApplication_Parameters = Replace(ExternalApplication_Parameters, "{d}", NomeCompletoFileDeviceTarget)
                                 ExternalApplicationIsPseudoprogrammer = False
@@ -231,7 +231,7 @@ Partial Public Class Programming
                     If myTabDevDef.Columns.Contains("ExtApp_FileName") Then
                         If StringModule.StringaNonNull(RowPulita, "ExtApp_FileName") <> "" Then
                             ExternalApplication = TranslatedFileName(RowPulita("ExtApp_FileName"))
-                            ExternalApplication_Parameters = RowPulita("ExtApp_Parameters")
+                            ExternalApplication_Parameters = StringModule.StringaNonNull(RowPulita, "ExtApp_Parameters")
 
                             ExternalApplication_Parameters = Replace(ExternalApplication_Parameters, "{d}", NomeCompletoFileDeviceTarget)
                         End If
@@ -288,7 +288,7 @@ Partial Public Class Programming
 
                     ' CDFX files are never sent over the bus; this exits with 1 and no
                     ' notification.
-                    If Path.GetExtension(NomeCompletoFileCalibrazione) = ".CDFX" Then
+                    If UCase(Path.GetExtension(NomeCompletoFileCalibrazione)) = ".CDFX" Then
                         TabDevices.Dispose()
                         GoTo UscitaSenzaCalibrare
                     End If
@@ -488,6 +488,7 @@ UscitaSenzaCalibrare:
                 ' 74 is WM_COPYDATA. The unmanaged buffer must stay valid until SendMessage
                 ' returns, because the receiver reads it during the call.
                 SuperSendMessageCopy(fDefectiveApplicationHandle, 74, CustomBase + 5, Myout)
+                Marshal.FreeCoTaskMem(plRetVal)
 
             End If
         Catch
@@ -661,7 +662,7 @@ UscitaSenzaCalibrare:
             ' Keeps the low 16 bits for the checksum wait. For example, 0x12345 becomes 0x2345.
             Lunghezza_programmazione_todopacket = Lunghezza_programmazione_todopacket Mod &H10000
 
-            Gestione_frmStato_Programmazione("SINGLE", Indirizzo_programmazione_iniziale.ToString & " / " & Indirizzo_programmazione_iniziale.ToString)
+            Gestione_frmStato_Programmazione("SINGLE", Indirizzo_programmazione_todopacket.ToString & " / " & Indirizzo_programmazione_iniziale.ToString)
             LoopDiAttesaCheckSumDopoSendFirmware(Lunghezza_programmazione_todopacket, devicename, StatoCorrente_Code, StatoCorrente_Text, CheckSum_TimeOutLimit_mSec, AllowRetry, NuovoAcknowledgeGiaRicevuto)
 
             ' Without a new acknowledge the next round cannot start, so this exits with the errors
