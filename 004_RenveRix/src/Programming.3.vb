@@ -518,7 +518,7 @@ ERR1:
             ByVal TempodiSpegnimentoIpotizzatoInSec As Double,
             ByVal MSG_Array() As String,
             ByVal LetturaInizioTSProibita As Boolean,
-            ByVal DurataLoopAckInmSec As Double,
+            ByRef DurataLoopAckInmSec As Double,
             ByVal Istruzioni() As Instruction, DeviceNameAux As String) As Integer
 
         Dim AddressDefaultConnA As CalneZa.AddressS
