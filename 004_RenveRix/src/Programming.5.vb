@@ -416,6 +416,10 @@ Partial Public Class Programming
 
                     Dim length As Integer
 
+                    If IO.File.Exists(FileBinario) = False Then
+                        Filtered_Gestione_MsgBox(owner, MessageDataSet, MenuDataSet, _languageCode, MsgBoxStyle.OkOnly, 200, New String() {" '" + FileBinario + "' "})
+                        GoTo Labelstop1
+                    End If
                     MemoryBytes = IO.File.ReadAllBytes(FileBinario)
                     length = MemoryBytes.Length
                     ' An odd-length image gets one zero byte appended so the length is even. For
