@@ -241,6 +241,7 @@ salta:
 
                         '   uscita con il tasto ESC
                         If (GetKeyState(&H1B) And &H8000) <> 0 Then
+                            RisultatoProgramming = ERRORE_Errore_in_ricezione_ENQ
                             Exit Do
                         End If
 
