@@ -588,19 +588,20 @@ Partial Public Class Programming
         Else
             ' non e' la pseudoprogrammazione
 
+            Dim parametri_app As String = ""
             If ExternalApplication_Parameters IsNot Nothing Then
-                ' The replaced text is stored back into the public field, so later calls find
-                ' no placeholders left and reuse this file and language.
-                ExternalApplication_Parameters = Replace(ExternalApplication_Parameters, "{l}", lingua_abbreviata(ErrorCode))
-                ExternalApplication_Parameters = Replace(ExternalApplication_Parameters, "{s}", FileFinale)
-                ExternalApplication_Parameters = Replace(ExternalApplication_Parameters, "{sb}", FileFinaleBinario)
+                ' The replaced text goes into a local copy, so the public field keeps its
+                ' placeholders for later calls.
+                parametri_app = Replace(ExternalApplication_Parameters, "{l}", lingua_abbreviata(ErrorCode))
+                parametri_app = Replace(parametri_app, "{s}", FileFinale)
+                parametri_app = Replace(parametri_app, "{sb}", FileFinaleBinario)
             Else
                 ExternalApplication_Parameters = ""
             End If
 
             ' With no application set, the return value stays 1.
             If ExternalApplication IsNot Nothing Then
-                LanciaPseudoProgrammerOAltro = ProgramExecProcess(ExternalApplication, ExternalApplication_Parameters)
+                LanciaPseudoProgrammerOAltro = ProgramExecProcess(ExternalApplication, parametri_app)
             End If
 
         End If
