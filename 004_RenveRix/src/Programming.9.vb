@@ -218,7 +218,7 @@ NonProgrammo:
                         Do
                             Application.DoEvents()
                         Loop While Not (_childProcess.HasExited Or (My.Computer.Clock.TickCount - starttime) > 1000)
-                        _childProcess.Kill()
+                        If Not _childProcess.HasExited Then _childProcess.Kill()
                     End If
                     _childProcess.Close()
                     _childProcess.Dispose()
