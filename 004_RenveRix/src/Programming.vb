@@ -294,7 +294,7 @@ Partial Public Class Programming
                             If tabMemoryMap.Columns.Contains("ExtApp_FileName") = True Then
                                 If StringaNonNull(foundRale(0), "ExtApp_FileName") <> "" Then
                                     ExternalApplication = BriraLix.TranslatedFileName(foundRale(0)("ExtApp_FileName"))
-                                    ExternalApplication_Parameters = foundRale(0)("ExtApp_Parameters")
+                                    ExternalApplication_Parameters = StringaNonNull(foundRale(0), "ExtApp_Parameters")
                                     ' "{d}" in the parameter string is replaced with the full
                                     ' path of the target device file. For example, "-d {d}"
                                     ' becomes "-d " followed by that path.
@@ -351,7 +351,7 @@ Partial Public Class Programming
                                 If tabMemoryMap.Columns.Contains("ExtApp_FileName") = True Then
                                     If StringaNonNull(foundRale(0), "ExtApp_FileName") <> "" Then
                                         ExternalApplication = BriraLix.TranslatedFileName(foundRale(0)("ExtApp_FileName"))
-                                        ExternalApplication_Parameters = foundRale(0)("ExtApp_Parameters")
+                                        ExternalApplication_Parameters = StringaNonNull(foundRale(0), "ExtApp_Parameters")
                                         ExternalApplication_Parameters = Replace(ExternalApplication_Parameters, "{d}", NomeCompletoFileDeviceTarget)
 
                                         ExternalApplicationIsPseudoprogrammer = False
