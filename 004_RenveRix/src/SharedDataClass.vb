@@ -7,7 +7,8 @@ Partial Public Class EvmeLor
     Implements IDisposable
 
     ''' <summary>
-    ''' This returns True when the file already exists or the template was copied into place.
+    ''' This returns True when the file already exists, was converted from a matching .PDB file,
+    ''' or the template was copied into place.
     ''' Exceptions are caught, and the function then returns False.
     ''' </summary>
     Public Function CheckProfileDatabaseFileName(ByVal databaseFileName As String) As Boolean
@@ -50,6 +51,7 @@ Partial Public Class EvmeLor
                                     ' WriteSchema stores the schema inline, so column types are
                                     ' restored when the file is read back.
                                     .WriteXml(databaseFileName, System.Data.XmlWriteMode.WriteSchema)
+                                    ris = True
                                 End With
                             End If
                         End With
