@@ -42,13 +42,15 @@ Public Class RemoteDeviceManagementTypeLibClass
 
     Public Function GetCommonDeviceSpok(ByVal DeviceName As String, ByRef Spok() As String) As Boolean Implements RemoteDeviceManagementInterface.GetCommonDeviceSpok
 
-        If Not (_communication.DevIDVAR.ContainsKey(DeviceName)) Then
-            Dim tempclass As New DeviceMapClass
-            _communication.DevIDVAR.Add(DeviceName, tempclass)
-            _communication.DevIDVAR.Item(DeviceName).StaticTableStartAddress.Initialize()
-        End If
+        SyncLock _communication.DevIDVAR
+            If Not (_communication.DevIDVAR.ContainsKey(DeviceName)) Then
+                Dim tempclass As New DeviceMapClass
+                _communication.DevIDVAR.Add(DeviceName, tempclass)
+                _communication.DevIDVAR.Item(DeviceName).StaticTableStartAddress.Initialize()
+            End If
 
-        Spok = _communication.DevIDVAR.Item(DeviceName).GetSpok()
+            Spok = _communication.DevIDVAR.Item(DeviceName).GetSpok()
+        End SyncLock
         Return True
 
     End Function
@@ -56,13 +58,15 @@ Public Class RemoteDeviceManagementTypeLibClass
     Public Function SetCommonDeviceSpok(ByVal DeviceName As String, ByVal Spok() As String) As Boolean Implements RemoteDeviceManagementInterface.SetCommonDeviceSpok
 
 
-        If Not (_communication.DevIDVAR.ContainsKey(DeviceName)) Then
-            Dim tempclass As New DeviceMapClass
-            _communication.DevIDVAR.Add(DeviceName, tempclass)
-            _communication.DevIDVAR.Item(DeviceName).StaticTableStartAddress.Initialize()
-        End If
+        SyncLock _communication.DevIDVAR
+            If Not (_communication.DevIDVAR.ContainsKey(DeviceName)) Then
+                Dim tempclass As New DeviceMapClass
+                _communication.DevIDVAR.Add(DeviceName, tempclass)
+                _communication.DevIDVAR.Item(DeviceName).StaticTableStartAddress.Initialize()
+            End If
 
-        _communication.DevIDVAR.Item(DeviceName).SetSpok(Spok)
+            _communication.DevIDVAR.Item(DeviceName).SetSpok(Spok)
+        End SyncLock
         Return True
 
     End Function
@@ -93,7 +97,9 @@ Public Class RemoteDeviceManagementTypeLibClass
         Dim starttime As Long
 
         starttime = System.Environment.TickCount
-        While (DatasetCache.Lock(NomeFile, NomeXML) = False) And ((System.Environment.TickCount - starttime) < 5000L)
+        result = DatasetCache.Lock(NomeFile, NomeXML)
+        While (result = False) And ((System.Environment.TickCount - starttime) < 5000L)
+            result = DatasetCache.Lock(NomeFile, NomeXML)
         End While
 
 
@@ -106,7 +112,7 @@ Public Class RemoteDeviceManagementTypeLibClass
         flaggtdato = False
         db = New DataSet
         'lock
-        WaitForLock(XMLFileName, XMLForLockingEnum.Generale)
+        If Not WaitForLock(XMLFileName, XMLForLockingEnum.Generale) Then Return False
 
         If DatasetCache.GetDataset(XMLFileName, db, XMLFileDate, XMLForLockingEnum.Device, False, False, Nothing, Nothing, Nothing, Nothing) Then
             flaggtdato = True
@@ -138,7 +144,7 @@ Public Class RemoteDeviceManagementTypeLibClass
         flaggetdato = False
         db = New DataSet
         'lock
-        WaitForLock(XMLFileName, XMLForLockingEnum.Device)
+        If Not WaitForLock(XMLFileName, XMLForLockingEnum.Device) Then Return False
 
         If (aptu = False) AndAlso (DatasetCache.GetDataset(XMLFileName, db, XMLFileDate, XMLForLockingEnum.Device, checksumexists, checksumresult, checksum_b1_value, checksum_b2_value, DeviceIsEncryptedFlag, DeviceIsPPFlag)) Then
             flaggetdato = True
@@ -168,7 +174,8 @@ Public Class RemoteDeviceManagementTypeLibClass
 
         flagsavedato = False
 
-        WaitForLock(XMLFilename, XMLForLockingEnum.Generale)
+        If Not WaitForLock(XMLFilename, XMLForLockingEnum.Generale) Then Return False
+        Try
 
 
         If _xmlManager.MyWriteXML_general_NOSERVER(db, XMLFilename, xmlwm, IsLocked) = True Then
@@ -178,7 +185,9 @@ Public Class RemoteDeviceManagementTypeLibClass
             flagsavedato = True
         End If
 
-        DatasetCache.UnLock(XMLFilename)
+        Finally
+            DatasetCache.UnLock(XMLFilename)
+        End Try
 
         Return flagsavedato
 
@@ -193,7 +202,8 @@ Public Class RemoteDeviceManagementTypeLibClass
         flagsavedato = False
 
 
-        WaitForLock(XMLFilename, XMLForLockingEnum.Device)
+        If Not WaitForLock(XMLFilename, XMLForLockingEnum.Device) Then Return False
+        Try
 
         If ModificatoDevice Then
 
@@ -208,7 +218,9 @@ Public Class RemoteDeviceManagementTypeLibClass
         End If
 
 
-        DatasetCache.UnLock(XMLFilename)
+        Finally
+            DatasetCache.UnLock(XMLFilename)
+        End Try
 
 
         Return flagsavedato
@@ -224,7 +236,8 @@ Public Class RemoteDeviceManagementTypeLibClass
 
         flagsavedato = False
 
-        WaitForLock(XMLFilename, XMLForLockingEnum.Device)
+        If Not WaitForLock(XMLFilename, XMLForLockingEnum.Device) Then Return False
+        Try
 
         If _xmlManager.MyWriteXML_device_WithoutNullFields_NOSERVER(ownerform, db, XMLFilename, xmlwm, criptato, IsLocked, checksum_b1_value, checksum_b2_value, aptu, aptuP, DeviceIsEncryptedFlag, DeviceIsPPFlag) = True Then
 
@@ -233,7 +246,9 @@ Public Class RemoteDeviceManagementTypeLibClass
             flagsavedato = True
         End If
 
-        DatasetCache.UnLock(XMLFilename)
+        Finally
+            DatasetCache.UnLock(XMLFilename)
+        End Try
 
         Return flagsavedato
 
