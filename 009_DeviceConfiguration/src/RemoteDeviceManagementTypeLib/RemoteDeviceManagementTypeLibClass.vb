@@ -31,6 +31,7 @@ Public Class RemoteDeviceManagementTypeLibClass
     Private _version As Long
     Private _datasetCache As DatasetDictionary
     Private _chartingValues As DataSet
+    Private Shared ReadOnly _deviceMapsLock As New Object
 #End Region
 
     Public Sub New()
@@ -58,23 +59,27 @@ Public Class RemoteDeviceManagementTypeLibClass
             Implements IRemoteDeviceManagementInterface.GetCommonDeviceSpok
         ' A device seen for the first time gets a fresh map, so the lookup after this block always
         ' finds an entry.
-        If Not DeviceMaps.ContainsKey(DeviceName) Then
-            Dim dmap As New DeviceMapClass
-            DeviceMaps.Add(DeviceName, dmap)
-            DeviceMaps(DeviceName).StaticTableStartAddress.Initialize()
-        End If
-        Spok = DeviceMaps(DeviceName).GetSpok
+        SyncLock _deviceMapsLock
+            If Not DeviceMaps.ContainsKey(DeviceName) Then
+                Dim dmap As New DeviceMapClass
+                DeviceMaps.Add(DeviceName, dmap)
+                DeviceMaps(DeviceName).StaticTableStartAddress.Initialize()
+            End If
+            Spok = DeviceMaps(DeviceName).GetSpok
+        End SyncLock
         ' Always True. A name that has not been seen yet returns the Spok of a newly created map.
         Return True
     End Function
     Public Function SetCommonDeviceSpok(DeviceName As String, Spok() As String) As Boolean _
         Implements IRemoteDeviceManagementInterface.SetCommonDeviceSpok
-        If Not DeviceMaps.ContainsKey(DeviceName) Then
-            Dim dmap As New DeviceMapClass
-            DeviceMaps.Add(DeviceName, dmap)
-            DeviceMaps(DeviceName).StaticTableStartAddress.Initialize()
-        End If
-        DeviceMaps(DeviceName).SetSpok(Spok)
+        SyncLock _deviceMapsLock
+            If Not DeviceMaps.ContainsKey(DeviceName) Then
+                Dim dmap As New DeviceMapClass
+                DeviceMaps.Add(DeviceName, dmap)
+                DeviceMaps(DeviceName).StaticTableStartAddress.Initialize()
+            End If
+            DeviceMaps(DeviceName).SetSpok(Spok)
+        End SyncLock
         Return True
     End Function
     Public Function GetStoredFileDate(XMLFileName As String, ByRef XMLFileDate As Date) As Boolean _
@@ -99,8 +104,11 @@ Public Class RemoteDeviceManagementTypeLibClass
     ''' </summary>
     Private Function WaitForLock(stringa As String, category As Integer) As Boolean
         Dim startTime As Long = System.Environment.TickCount
-        While _datasetCache.Lock(stringa, category) = False And System.Environment.TickCount - startTime < 5000
+        Dim acquired As Boolean = False
+        While Not acquired And System.Environment.TickCount - startTime < 5000
+            acquired = _datasetCache.Lock(stringa, category)
         End While
+        Return acquired
     End Function
     Public Function MyReadXML_general(ByRef db As DataSet,
                                       XMLFileName As String,
@@ -114,7 +122,7 @@ Public Class RemoteDeviceManagementTypeLibClass
 
         ' The DataSet the caller passed in is dropped here, before any lookup.
         db = New DataSet
-        WaitForLock(XMLFileName, 0)
+        If Not WaitForLock(XMLFileName, 0) Then Return False
         ' On a cache hit the dataset and its stored date are returned without touching the disk.
         If _datasetCache.GetDataset(XMLFileName, db, XMLFileDate, 0) Then
             Ritorno = True
@@ -193,7 +201,7 @@ Public Class RemoteDeviceManagementTypeLibClass
         Dim Ritorno As Boolean = False
 
         db = New DataSet
-        WaitForLock(XMLFileName, 1)
+        If Not WaitForLock(XMLFileName, 1) Then Return False
         Dim Fatto As Boolean = False
         ' When aptu is True the cache is skipped and the file is always read from disk. The result
         ' is still cached afterwards.
@@ -237,7 +245,8 @@ Public Class RemoteDeviceManagementTypeLibClass
                        Optional MyEncoding As Integer = 1252) As Boolean _
             Implements IRemoteDeviceManagementInterface.MyWriteXML_general
         Dim Ritorno As Boolean = False
-        WaitForLock(XMLFilename, 0)
+        If Not WaitForLock(XMLFilename, 0) Then Return False
+        Try
         ' The cache is updated only after the write succeeds. A failed write leaves the previously
         ' cached dataset in place.
         If SharedState.XmlAccess.MyWriteXML_general_NOSERVER(db, XMLFilename, xmlwm, IsLocked, MyEncoding) Then
@@ -246,7 +255,9 @@ Public Class RemoteDeviceManagementTypeLibClass
             _datasetCache.SetDataset(XMLFilename, True, False, db, XMLFileDate, 0)
             Ritorno = True
         End If
-        _datasetCache.UnLock(XMLFilename)
+        Finally
+            _datasetCache.UnLock(XMLFilename)
+        End Try
         Return Ritorno
     End Function
     Public Function MyWriteXML_device_WithoutNullFields(ByRef db As DataSet,
@@ -291,7 +302,8 @@ Public Class RemoteDeviceManagementTypeLibClass
                       Optional ByRef DeviceIsPPFlag As Boolean = False) As Boolean _
              Implements IRemoteDeviceManagementInterface.MyWriteXML_device_WithoutNullFields
         Dim Ritorno As Boolean = False
-        WaitForLock(XMLFilename, 1)
+        If Not WaitForLock(XMLFilename, 1) Then Return False
+        Try
         If SharedState.XmlAccess.MyWriteXML_device_WithoutNullFields_NOSERVER(ownerform, db,
                                                         XMLFilename,
     xmlwm,
@@ -306,7 +318,9 @@ Public Class RemoteDeviceManagementTypeLibClass
             _datasetCache.SetDataset(XMLFilename, True, False, db, XMLFiledate, 1, True, True, checksum_b1_value, checksum_b2_value, DeviceIsEncryptedFlag, DeviceIsPPFlag)
             Ritorno = True
         End If
-        _datasetCache.UnLock(XMLFilename)
+        Finally
+            _datasetCache.UnLock(XMLFilename)
+        End Try
         Return Ritorno
     End Function
     Public Function Version() As Long _
