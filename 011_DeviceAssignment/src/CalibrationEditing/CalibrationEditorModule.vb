@@ -668,9 +668,9 @@ Namespace CalibrationEditing
                 ReDim FullDR_upload_leggibili_EDIT(-1)
                 ReDim FullDR_upload_leggibili_NO_EDIT(-1)
                 MainMenuStartup.SharedData.RicavaInsiemi_download_upload_editable_exportable(CalibrationTypeRows, 3, FullDR_download_scrivibili_EDIT, FullDR_download_scrivibili_NO_EDIT, FullDR_upload_leggibili_EDIT, FullDR_upload_leggibili_NO_EDIT)
-                ' Only the first row of the readable, editable set returned above is used, so that
-                ' set must not be empty.
-                If CStr(FullDR_upload_leggibili_EDIT(0).Item(ColumnName)) <> "" Then
+                ' Only the first row of the readable, editable set returned above is used; with
+                ' none, or no reset address in it, nothing is reset.
+                If FullDR_upload_leggibili_EDIT.Length > 0 AndAlso Convert.ToString(FullDR_upload_leggibili_EDIT(0).Item(ColumnName)) <> "" Then
                     Dim messaggio(-1) As String
                     Dim result As MsgBoxResult
 
@@ -1025,6 +1025,7 @@ Namespace CalibrationEditing
 
                 If MainMenuStartup.StartCommServer() = True Then
                     If MainMenuStartup.ServerNodes(0).ECTCommObj.SCO_Client_LockForMe() = 1 Then
+                        Try
                         Dim tableAddress As AddressS
                         tableAddress = New AddressS
                         tableAddress = MainMenuStartup.ServerNodes(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(True, deviceKey, True, True)
@@ -1070,7 +1071,9 @@ Namespace CalibrationEditing
                                 End If
                             End If
                         End If
+                        Finally
                         MainMenuStartup.ServerNodes(0).ECTCommObj.SCO_Client_UnLockForMe()
+                        End Try
                     Else
                         'Blocco della risorsa non riuscito.
                         Dim noParams(-1) As String
@@ -1249,7 +1252,7 @@ Namespace CalibrationEditing
                                             Array.Copy(OldBytesBuffer, 1, TempArray_before, 1, OldBytesBufferSize)
 
                                             For changeIndex As Integer = 0 To ModifiedByteInfos.Length - 1
-                                                Dim Addz As Integer = EditData.CalibrationStartAddress + ModifiedByteInfos(changeIndex).offset
+                                                Dim Addz As Long = EditData.CalibrationStartAddress + ModifiedByteInfos(changeIndex).offset
                                                 Dim AvvertenzaAddz As Integer = Addz - CalibrationStartAddress2
 
                                                 ' Position inside the span, plus 1 because slot 0 is
@@ -1331,7 +1334,7 @@ Namespace CalibrationEditing
                                             Array.Copy(OldBytesBuffer, 1, TempArray_after, 1, OldBytesBufferSize)
 
                                             For changeIndex As Integer = 0 To ModifiedByteInfos.Length - 1
-                                                Dim Addz As Integer = EditData.CalibrationStartAddress + ModifiedByteInfos(changeIndex).offset
+                                                Dim Addz As Long = EditData.CalibrationStartAddress + ModifiedByteInfos(changeIndex).offset
                                                 Dim AvvertenzaAddz As Integer = Addz - CalibrationStartAddress2
 
                                                 If AvvertenzaAddz >= 0 And AvvertenzaAddz < TempArray_after.Length Then

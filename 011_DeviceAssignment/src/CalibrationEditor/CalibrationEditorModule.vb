@@ -133,6 +133,7 @@ Namespace CalibrationEditor
 
                 If AppState.TryConnect() Then
                     If AppState.Devices(0).ECTCommObj.SCO_Client_LockForMe = 1 Then
+                        Try
                         Dim adrsTabStatic As New CalneZa.AddressS
                         adrsTabStatic = AppState.Devices(0).ECTCommObj.SCO_get_indirizzo_inizio_tab_statica(True, BaseName, True)
                         If adrsTabStatic.IsOK Then
@@ -173,7 +174,9 @@ Namespace CalibrationEditor
                                 End If
                             End If
                         End If
+                        Finally
                         AppState.Devices(0).ECTCommObj.SCO_Client_UnLockForMe()
+                        End Try
                     Else
                         AppState.ShowMessage(My.Forms.MainWindow, ResourceStrings.AppTitle, ResourceStrings.TextDatabase, AppState.Language, MsgBoxStyle.OkOnly, 79, New String() {})
                     End If
@@ -327,7 +330,7 @@ Namespace CalibrationEditor
                                             For cdx2 = 0 To ar.Length - 1
                                                 Dim c As CalneZa.EvneZa.ModifiedByteInfo
                                                 c = ar(cdx2)
-                                                Dim absAddr As Integer = Me.EditedCalibration.CalibrationStartAddress + c.offset
+                                                Dim absAddr As Long = Me.EditedCalibration.CalibrationStartAddress + c.offset
                                                 Dim relativeAddr As Integer = absAddr - startAddr
                                                 If relativeAddr >= 0 And relativeAddr < datiDaScrivere.Length Then
                                                     datiDaScrivere(1 + relativeAddr) = c.valueBefore
@@ -410,7 +413,7 @@ Namespace CalibrationEditor
                                             For cdx2 = 0 To ar.Length - 1
                                                 Dim c As CalneZa.EvneZa.ModifiedByteInfo
                                                 c = ar(cdx2)
-                                                Dim absAddr As Integer = Me.EditedCalibration.CalibrationStartAddress + c.offset
+                                                Dim absAddr As Long = Me.EditedCalibration.CalibrationStartAddress + c.offset
                                                 Dim relativeAddr As Integer = absAddr - startAddr
                                                 If relativeAddr >= 0 And relativeAddr < datiDaScrivere.Length Then
                                                     datiDaScrivere(1 + relativeAddr) = c.valueAfter
@@ -694,6 +697,7 @@ Namespace CalibrationEditor
                         Dim tempFileName As String = ""
                         Try
                             tempFileName = System.IO.Path.GetTempFileName
+                            System.IO.File.Delete(tempFileName)
                             ' The temp name is changed to .RTF so the editor receives a file with
                             ' that extension.
                             tempFileName = System.IO.Path.GetDirectoryName(tempFileName) & "\" & System.IO.Path.GetFileNameWithoutExtension(tempFileName) & ".RTF"
@@ -1520,7 +1524,7 @@ jumper:
             Dim dao() As DataRow = New DataRow() {} 'esportazione
             Dim nao() As DataRow = New DataRow() {} 'import
             AppState.SharedData.ricavaInsiemi_download_upload_editable_exportable(al, 3, bao, cbX, dao, nao)
-            If CStr(dao(0).Item(resetColumn)) = "" Then Exit Sub
+            If dao.Length = 0 OrElse IsDBNull(dao(0).Item(resetColumn)) OrElse CStr(dao(0).Item(resetColumn)) = "" Then Exit Sub
             If AppState.ShowMessage(My.Forms.MainWindow, ResourceStrings.AppTitle, ResourceStrings.TextDatabase, AppState.Language, MsgBoxStyle.YesNo, 78, New String() {}) <> MsgBoxResult.Yes Then
             Else
                 Dim ctw As New TalvaLor.CtrlWinClass()
