@@ -190,10 +190,10 @@ Class AssignDeviceForm
                                         ' the search then stops.
                                         If UCase(Trim(CStr(MappaDevice.Rows.Item(RowIndex).Cells.Item(0).Value))) = dbFileBaseName Then
                                             If dbFileBaseName <> "" Then
-                                                ' Every occurrence of the base name in the path is
-                                                ' replaced. For example, "C:\ABC\ABC.DDB" with ABC
-                                                ' mapped to XYZ becomes "C:\XYZ\XYZ.DDB".
-                                                DBfullname = Replace(UCase(DBfullname), dbFileBaseName, CStr(MappaDevice.Rows.Item(RowIndex).Cells.Item(1).Value))
+                                                ' Each name of the path that is the base name with an
+                                                ' extension is replaced. For example, "C:\ABCS\ABC.DEV\ABC.DDB"
+                                                ' with ABC mapped to XYZ becomes "C:\ABCS\XYZ.DEV\XYZ.DDB".
+                                                DBfullname = Mid(Replace("\" & UCase(DBfullname), "\" & dbFileBaseName & ".", "\" & CStr(MappaDevice.Rows.Item(RowIndex).Cells.Item(1).Value) & "."), 2)
                                             Else
                                                 If CStr(MappaDevice.Rows.Item(RowIndex).Cells.Item(1).Value) <> "" Then
                                                     ' Reached only for a row whose column 0 is blank.
@@ -241,7 +241,7 @@ Class AssignDeviceForm
                                     For RowIndex = 0 To MappaDevice.Rows.Count - 1
                                         If UCase(Trim(CStr(MappaDevice.Rows.Item(RowIndex).Cells.Item(0).Value))) = dbFileBaseName Then
                                             If dbFileBaseName <> "" Then
-                                                DBfullname = Replace(UCase(DBfullname), dbFileBaseName, CStr(MappaDevice.Rows.Item(RowIndex).Cells.Item(1).Value))
+                                                DBfullname = Mid(Replace("\" & UCase(DBfullname), "\" & dbFileBaseName & ".", "\" & CStr(MappaDevice.Rows.Item(RowIndex).Cells.Item(1).Value) & "."), 2)
                                             Else
                                                 If CStr(MappaDevice.Rows.Item(RowIndex).Cells.Item(1).Value) <> "" Then
                                                     DBfullname = Replace(UCase(DBfullname), "\.DEV", "\" & CStr(MappaDevice.Rows.Item(RowIndex).Cells.Item(1).Value) & ".DEV")
@@ -264,7 +264,7 @@ Class AssignDeviceForm
                     ' Matches extensions of exactly four characters whose last character is X,
                     ' such as "WDBX"; Substring(3) must be exactly "X".
                     If DaHereExtension.Length > 3 AndAlso DaHereExtension.Substring(3) = "X" Then
-                        ' Any exception here is swallowed. If it happens before WriteXml, the file
+                        ' Any exception here is reported to the user. If it happens before WriteXml, the file
                         ' is left as it was and the remaining files are still processed.
                         Try
                             Dim modificato As Boolean = False
@@ -283,12 +283,12 @@ Class AssignDeviceForm
                                 If RoupeDBApply.Tables(TabOf).Columns.Contains("DeviceName") Then
                                     If RoupeDBApply.Tables(TabOf).Rows.Count > 0 Then
                                         For RowOf As Integer = 0 To RoupeDBApply.Tables(TabOf).Rows.Count - 1
-                                            Dim DBfullname As String = CStr(RoupeDBApply.Tables(TabOf).Rows(RowOf).Item("DeviceName"))
+                                            Dim DBfullname As String = Convert.ToString(RoupeDBApply.Tables(TabOf).Rows(RowOf).Item("DeviceName"))
                                             If DBfullname <> "" Then
                                                 For RowIndex = 0 To MappaDevice.Rows.Count - 1
-                                                    ' DeviceName is not upper-cased before comparing, so
-                                                    ' only names stored in uppercase can match a row.
-                                                    If UCase(Trim(CStr(MappaDevice.Rows.Item(RowIndex).Cells.Item(0).Value))) = DBfullname Then
+                                                    ' DeviceName is upper-cased before comparing, so
+                                                    ' names stored in any case can match a row.
+                                                    If UCase(Trim(CStr(MappaDevice.Rows.Item(RowIndex).Cells.Item(0).Value))) = UCase(DBfullname) Then
                                                         If DBfullname <> "" Then
                                                             RoupeDBApply.Tables(TabOf).Rows(RowOf).Item("DeviceName") = CStr(MappaDevice.Rows.Item(RowIndex).Cells.Item(1).Value)
                                                         Else
@@ -309,6 +309,7 @@ Class AssignDeviceForm
                             End If
                             RoupeDBApply = Nothing
                         Catch exc As Exception
+                            MsgBox(DaHere & vbCrLf & exc.Message, MsgBoxStyle.Exclamation)
 
                         End Try
                     End If
@@ -324,9 +325,13 @@ Class AssignDeviceForm
         Dim TmpDevName As String
         Dim Trovato As Integer
         '
+        If MappaDevice.Rows.Count = 0 OrElse LocY < 0 Then Exit Sub
         Trovato = CInt(Fix(LocY / MappaDevice.Rows.Item(0).Height))
+        If Trovato >= MappaDevice.Rows.Count Then Exit Sub
         ' The dropped text goes into column 1 exactly as dropped.
         TmpDevName = e.Data.GetData(DataFormats.Text).ToString()
+        Dim DropCell As DataGridViewComboBoxCell = TryCast(MappaDevice.Rows.Item(Trovato).Cells.Item(1), DataGridViewComboBoxCell)
+        If DropCell Is Nothing OrElse Not DropCell.Items.Contains(TmpDevName) Then Exit Sub
         MappaDevice.Rows.Item(Trovato).Cells.Item(1).Value = TmpDevName
         '
     End Sub
