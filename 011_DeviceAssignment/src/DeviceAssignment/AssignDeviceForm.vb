@@ -271,11 +271,13 @@ Friend Class AssignDeviceForm
                                         If (thisName2 <> "") Then
 
                                             If (CStr(MappaDevice.Rows.Item(myth).Cells(1).Value).ToUpper <> "_NOCHANGE") Then
-                                                ' Replace works on the whole upper-cased path and
+                                                ' Replace works on the names of the upper-cased path
+                                                ' that are the device's name with an extension, and
                                                 ' puts in the new name in the combo item's own case.
                                                 ' Example: thisName2 "PUMP" and new name "Valve"
-                                                ' turn "X\PUMP.DDB" into "X\Valve.DDB".
-                                                ToPaThex = Replace(UCase(ToPaThex), thisName2, CStr(MappaDevice.Rows.Item(myth).Cells(1).Value))
+                                                ' turn "X\PUMPS\PUMP.DEV\PUMP.DDB" into
+                                                ' "X\PUMPS\Valve.DEV\Valve.DDB".
+                                                ToPaThex = Mid(Replace("\" & UCase(ToPaThex), "\" & thisName2 & ".", "\" & CStr(MappaDevice.Rows.Item(myth).Cells(1).Value) & "."), 2)
 
                                             End If
 
@@ -297,10 +299,11 @@ Friend Class AssignDeviceForm
 
 
                                         ' Writes only when the stored name is non-empty and
-                                        ' differs from ToPaThex. The row's address is written
+                                        ' differs from ToPaThex both as stored and in upper
+                                        ' case. The row's address is written
                                         ' together with it, so a record whose path stays the same
                                         ' keeps its old CanAdr.
-                                        If Dbn.EFIDtbTableRecordSet("DBName") <> "" And Dbn.EFIDtbTableRecordSet("DBName") <> ToPaThex Then
+                                        If Dbn.EFIDtbTableRecordSet("DBName") <> "" And Dbn.EFIDtbTableRecordSet("DBName") <> ToPaThex And UCase(Dbn.EFIDtbTableRecordSet("DBName")) <> ToPaThex Then
                                             Dbn.EFIDtbTableRecordSet("DBName") = ToPaThex
 
                                             Dbn.EFIDtbTableRecordSet("CanAdr") = CanAddress(myth)
@@ -362,7 +365,7 @@ Friend Class AssignDeviceForm
                                         If (thisName2 <> "") Then
 
                                             If (CStr(MappaDevice.Rows.Item(myth).Cells(1).Value).ToUpper <> "_NOCHANGE") Then
-                                                ToPaThex = Replace(UCase(ToPaThex), thisName2, CStr(MappaDevice.Rows.Item(myth).Cells(1).Value))
+                                                ToPaThex = Mid(Replace("\" & UCase(ToPaThex), "\" & thisName2 & ".", "\" & CStr(MappaDevice.Rows.Item(myth).Cells(1).Value) & "."), 2)
 
                                             End If
 
@@ -414,8 +417,8 @@ Friend Class AssignDeviceForm
             ' "X", while "WDBXY" gives "XY" and is skipped.
             If Colrest.Length > 3 AndAlso Colrest.Substring(3) = "X" Then
 
-                ' An exception in one file ends work on that file only, and the loop goes on with
-                ' the next.
+                ' An exception in one file ends work on that file only and is reported, and the
+                ' loop goes on with the next.
                 Try
 
 
@@ -438,16 +441,14 @@ Friend Class AssignDeviceForm
                             If tmpds.Tables.Item(i_t).Rows.Count > 0 Then
 
                                 For i2 As Integer = 0 To tmpds.Tables.Item(i_t).Rows.Count - 1
-                                    ' CStr throws on a DBNull DeviceName. The Catch then drops the
-                                    ' rest of this file, and nothing is written for it.
-                                    Dim ThisCellValue As String = CStr(tmpds.Tables.Item(i_t).Rows.Item(i2)("DeviceName"))
+                                    ' A DBNull DeviceName reads as empty and is skipped.
+                                    Dim ThisCellValue As String = UCase(Convert.ToString(tmpds.Tables.Item(i_t).Rows.Item(i2)("DeviceName")))
 
                                     If ThisCellValue <> "" Then
                                         For myth As Integer = 0 To MappaDevice.Rows.Count - 1
-                                            ' The stored DeviceName is compared as it is, so only
-                                            ' names stored in upper case can match a row. "PUMP"
-                                            ' matches a row showing "PUMP" or "pump", and "Pump"
-                                            ' matches none.
+                                            ' The stored DeviceName is compared in upper case, so
+                                            ' "PUMP", "Pump" and "pump" match a row showing "PUMP"
+                                            ' or "pump".
                                             If (UCase(Trim(CStr(MappaDevice.Rows.Item(myth).Cells(0).Value))) = ThisCellValue) Then
 
                                                 If (ThisCellValue <> "") Then
@@ -497,7 +498,7 @@ Friend Class AssignDeviceForm
                     tmpds = Nothing
 
                 Catch ex As Exception
-
+                    MsgBox(src & vbCrLf & ex.Message, MsgBoxStyle.Exclamation)
                 End Try
 
             End If
@@ -520,6 +521,8 @@ Friend Class AssignDeviceForm
         ' lands on row 0.
         Dim ItemIndex As Integer = Hc \ MappaDevice.Rows.Item(0).Height
         If ItemIndex < 0 OrElse ItemIndex >= MappaDevice.Rows.Count Then Exit Sub
+        ' Only a name among the row's combo items is taken.
+        If Not CType(MappaDevice.Rows.Item(ItemIndex).Cells(1), DataGridViewComboBoxCell).Items.Contains(e.Data.GetData(DataFormats.Text).ToString) Then Exit Sub
 
         MappaDevice.Rows.Item(ItemIndex).Cells(1).Value = e.Data.GetData(DataFormats.Text).ToString
 
