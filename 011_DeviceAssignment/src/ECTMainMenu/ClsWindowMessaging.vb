@@ -297,7 +297,12 @@ Namespace ECTMainMenu
 
         Public Sub Dispose() Implements IDisposable.Dispose
             If Not Me.Handle.Equals(IntPtr.Zero) Then
-                Me.ReleaseHandle()
+                Try
+                    Me.DestroyHandle()
+                Catch ex As InvalidCastException
+                    ' Mono's X11 back end destroys only the windows of controls: this one is released.
+                    Me.ReleaseHandle()
+                End Try
             End If
         End Sub
 
