@@ -568,7 +568,7 @@ Module MainMenuStartup
         Dim wasOpen As Boolean
         wasOpen = IsModalDialogOpen
         IsModalDialogOpen = True
-        ShowMessageBox = FormAndControlModule.Gestione_MsgBox(My.Forms.MainMenuForm, My.Application.Info.Title, languageData, commonData, product, style, messageIndex, args)
+        ShowMessageBox = FormAndControlModule.Gestione_MsgBox(owner, My.Application.Info.Title, languageData, commonData, product, style, messageIndex, args)
         IsModalDialogOpen = wasOpen
     End Function
 
