@@ -129,11 +129,15 @@ Namespace FmeJoyRIrOjpatE9Kh
             End If
 
             ' The charting tool is looked up again after each close message, and the loop ends
-            ' only when the lookup returns zero. This lets more than one charting window be
-            ' closed. The last argument is True here, unlike the single lookups above.
+            ' when the lookup returns zero or a window that was already sent a close message.
+            ' This lets more than one charting window be closed. The last argument is True here,
+            ' unlike the single lookups above.
+            Dim ClosedHandles As New System.Collections.Generic.List(Of IntPtr)
             Do
                 ProcessHandle = ProcessAndWindowModule.FindProcessByWindowName(Nothing, "EFI_ECTDN_CHARTINGTOOL_MSG_MANAGER", True)
                 If (ProcessHandle.ToInt32() <> 0) Then
+                    If ClosedHandles.Contains(ProcessHandle) Then Exit Do
+                    ClosedHandles.Add(ProcessHandle)
                     MessageModule.SuperSendMessage(ProcessHandle, CommonModuleAC.WM_ECTDN_CLOSE, 0, 0)
                 End If
             Loop Until (ProcessHandle.ToInt32() = 0)
