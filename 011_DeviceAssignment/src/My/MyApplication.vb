@@ -49,8 +49,10 @@ Namespace My
 
             MainMenuStartup.AboutDialog = New AboutBox(Info)
 
-            ' Runs on every start, carrying over settings saved by the previous version.
-            My.Settings.Upgrade()
+            ' Runs when the stored version differs from this one, carrying over settings saved by the previous version.
+            If localVersion <> Info.Version.ToString Then
+                My.Settings.Upgrade()
+            End If
 
             MainMenuStartup.GeneralSettings = New ECTGPSettings(System.Environment.SpecialFolder.ApplicationData, Info.AssemblyName)
             MainMenuStartup.ExtraArguments = Info.DirectoryPath
