@@ -109,6 +109,7 @@ Module ProfileModule
 		Dim Extension As String = ""
 		Dim path_nome_file_dest As String = ""
 		Dim Response As MsgBoxResult
+		Dim cartella_creata As Boolean = False
 
 		Try
 			' The upper-cased name is used for the profile folder and database names. The path as
@@ -124,9 +125,10 @@ Module ProfileModule
                 Response = FormAndControlModule.Gestione_MsgBox(MainMenuForm, My.Application.Info.Title, LanguageHelper.MainMenuData, LanguageHelper.CommonMenuData, MainMenuStartup.ProductName, MsgBoxStyle.OkOnly, 16, MsgParam)
 				Exit Sub
 			Else
-				' Once created, the folder stays if a later step throws, since errors are only
-				' logged. A retry with the same name then stops at the check above.
+				' Once created, the folder is removed again if a later step throws, so a retry
+				' with the same name is not stopped by the check above.
 				System.IO.Directory.CreateDirectory(path_nome_file)
+				cartella_creata = True
 			End If
 			path_nome_file_dest = path_nome_file & Chr(92) & name & ".PDBX"
 			My.Computer.FileSystem.CopyFile(nome_da_salvare, path_nome_file_dest, True)
@@ -135,6 +137,14 @@ Module ProfileModule
 			Dim esito As Boolean = CopyProfileFolder(folder, path_nome_file)
 		Catch ex As Exception
 			CommonModuleAC.SuperDebugPrint("catch: " & ex.Message)
+			If cartella_creata Then
+				Try
+					System.IO.Directory.Delete(path_nome_file, True)
+				Catch ex2 As Exception
+					CommonModuleAC.SuperDebugPrint("catch: " & ex2.Message)
+				End Try
+			End If
+			MsgBox(ex.Message, MsgBoxStyle.Exclamation, My.Application.Info.Title)
 		End Try
 
 	End Sub
@@ -425,9 +435,8 @@ Module ProfileModule
 
                     percorso_profilo = EvneZa.GET_Directory_Data_ECT("") & "\USER\" & nome_profilo & ".USR"
 
-                    ' Covers an MRU entry whose folder was removed, and also an empty entry
-                    ' returned by GetRecentProfiles. In both cases DEFAULT is used and its folder
-                    ' is created if absent.
+                    ' Covers an MRU entry whose folder was removed: DEFAULT is then used and its
+                    ' folder is created if absent.
                     If Not Directory.Exists(percorso_profilo) Then
                         nome_profilo = "DEFAULT"
                         percorso_profilo = EvneZa.GET_Directory_Data_ECT("") & "\USER\" & nome_profilo & ".USR"
@@ -645,10 +654,10 @@ Module ProfileModule
             Try
                 ' Each name is looked up and deleted on its own, so a failure on one does not stop
                 ' the rest. The file is written once, after the loop.
-                Dim drProfile() As DataRow = profileDataSet.Tables("Profile").Select(Convert.ToString("Name = '") & ECTSCLibrary2.Data.EscapeLikeValue(profile_name) & "'")
+                Dim drProfile() As DataRow = profileDataSet.Tables("Profile").Select(Convert.ToString("Name = '") & Replace(profile_name, "'", "''") & "'")
 
                 If drProfile.Length > 0 Then
-                    drProfile(0).Delete()
+                    profileDataSet.Tables("Profile").Rows.Remove(drProfile(0))
                 End If
             Catch ex As Exception
                 Dim s_msg_error As String = ex.Message
@@ -838,11 +847,11 @@ Module ProfileModule
 
         Next
 
-        ' When no row with a Name is found, idxProfile stays -1 and the array keeps its full
-        ' length of empty entries. A Length above zero therefore does not by itself mean a profile
-        ' was returned.
+        ' When no row with a Name is found, idxProfile stays -1 and the array is empty.
         If idxProfile >= 0 Then
             ReDim Preserve aProfile(idxProfile)
+        Else
+            ReDim aProfile(-1)
         End If
 
         GetRecentProfiles = aProfile
