@@ -83,6 +83,7 @@ Namespace UserProfiles
             Dim INITIAL_PROFILE_NAME_ As String = ""
             Dim new_profile_name_ As String = ""
             Dim ext_Name As String = ""
+            Dim dir_created As Boolean = False
 
             Try
                 ' Uppercased first, so every name derived from the archive path is uppercase too.
@@ -104,6 +105,7 @@ Namespace UserProfiles
                 End If
                 ' copia dei file 
                 System.IO.Directory.CreateDirectory(user_profile_dir)
+                dir_created = True
                 ' The imported database is copied to <name>.PDBX inside the new folder, replacing
                 ' any file already there.
                 new_profile_name_ = user_profile_dir & "\" & INITIAL_PROFILE_NAME_ & ".PDBX"
@@ -114,6 +116,14 @@ Namespace UserProfiles
 
             Catch ex As Exception
                 SuperDebugPrint("catch: " & ex.Message)
+                If dir_created Then
+                    Try
+                        System.IO.Directory.Delete(user_profile_dir, True)
+                    Catch exd As Exception
+                        SuperDebugPrint("catch: " & exd.Message)
+                    End Try
+                End If
+                MsgBox(ex.Message, MsgBoxStyle.Exclamation, My.Application.Info.Title)
             End Try
         End Sub
 
@@ -667,7 +677,7 @@ Namespace UserProfiles
             ' Second pass: index rows whose name matches no supplied folder are removed. Empty
             ' entries in ProfileNames are ignored in both passes.
             tabella_profili = GetProfileTable()
-            For Each row_profili As DataRow In tabella_profili.Rows
+            For Each row_profili As DataRow In tabella_profili.Select()
                 Dim profilo_s3_code As String
                 profilo_s3_code = CStr(row_profili.Item("Name")).ToUpper
                 Dim trovato As Boolean = False
@@ -681,7 +691,7 @@ Namespace UserProfiles
                     End If
                 Next
                 If Not trovato Then
-                    DeleteProfile(profilo_s3_code.Replace("'", "''") & "')")
+                    DeleteProfile(profilo_s3_code)
                     isdeleted = True
                 End If
             Next
@@ -726,6 +736,8 @@ Namespace UserProfiles
                 ' Shrinks the array to the rows actually filled, e.g. Number = 5 with 2 rows gives
                 ' 2 entries.
                 ReDim Preserve result(progressivo)
+            Else
+                ReDim result(-1)
             End If
             GetRecentProfiles = result
         End Function
