@@ -113,7 +113,7 @@ Module AppState
             Else
 
                 'Cerca Directory di Default DEFAULT.USR e se la trova la usa, se non la trova usa la prima disponibile
-                If Not Directory.Exists(GET_Directory_Data_ECT("") & "\USER\\*.USR") Then
+                If Directory.GetDirectories(GET_Directory_Data_ECT("") & "\USER\", "*.USR").Length = 0 Then
                     If Not Directory.Exists(GET_Directory_Data_ECT("") & "\USER\DEFAULT.USR") Then
                         Directory.CreateDirectory(GET_Directory_Data_ECT("") & "\USER\DEFAULT.USR")
                     End If
