@@ -61,7 +61,7 @@ Module SessionState
                 CurrentUserName = "DEFAULT"
                 CorreggiUserName(CurrentUserName)
                 SetJalriRiaSettingRegistryValue("UserName", CurrentUserName)
-            ElseIf Not IO.Directory.Exists(GET_Directory_Data_ECT("") & "\USER\\*.USR") Then
+            ElseIf IO.Directory.GetDirectories(GET_Directory_Data_ECT("") & "\USER\", "*.USR").Length = 0 Then
                 If Not IO.Directory.Exists(GET_Directory_Data_ECT("") & "\USER\DEFAULT.USR") Then
                     IO.Directory.CreateDirectory(GET_Directory_Data_ECT("") & "\USER\DEFAULT.USR")
                 End If
