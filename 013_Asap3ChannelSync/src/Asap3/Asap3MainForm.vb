@@ -164,7 +164,7 @@ Public Class Asap3MainForm
 
                 StartWithCurrentDeviceButton.Text = DeviceSession.AppContext.Lng("Asap3MainForm", "BUTTON_START", Nothing) & " " & innerDeviceID
 
-                If Not StartWithCurrentDeviceButton.Enabled Then
+                If StartWithCurrentDeviceButton.Enabled <> (innerDeviceID.Trim() <> "") Then
                     ' Starting with the current device needs a non-empty device ID.
                     StartWithCurrentDeviceButton.Enabled = (innerDeviceID.Trim() <> "")
 
