@@ -37,9 +37,9 @@ Public Class FrmSetCom
         Select Case e.KeyCode
             Case Keys.Escape
                 If abilitakey = True Then
-                    ' Escape closes directly, without the settings reload that the Cancel button
+                    ' Escape closes through the same settings reload that the Cancel button
                     ' does.
-                    Me.Close()
+                    Gestione_frmSetCom_CANCEL()
                 End If
         End Select
     End Sub
