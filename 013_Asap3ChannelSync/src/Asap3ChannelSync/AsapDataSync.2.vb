@@ -281,6 +281,7 @@ Namespace Asap3ChannelSync
                         OpenAsapLog()
 
 
+                        Try
                         While Asap3Shared.SocketConnected(Asap3Shared.TCPclient)
                             IsReceiving = True
                             If worker.CancellationPending Then
@@ -345,6 +346,7 @@ Namespace Asap3ChannelSync
                                 End If
                             End If
                         End While
+                        Finally
                         IsReceiving = False
 
 
@@ -354,6 +356,7 @@ Namespace Asap3ChannelSync
                         CleanUpSession()
 
                         Asap3Shared.TCPclient.Close()
+                        End Try
 
                     End If ' end se è possibile server prima connessione in arrivo
                 Loop Until stopLoop
@@ -432,6 +435,11 @@ Namespace Asap3ChannelSync
                                 received = 0
                             ElseIf messageLength <= received Then
 
+                                Dim remainder() As Byte = {}
+                                Array.Resize(remainder, received - messageLength)
+                                If remainder.Length > 0 Then
+                                    Array.Copy(buffer, messageLength, remainder, 0, remainder.Length)
+                                End If
                                 Array.Resize(buffer, messageLength)
                                 If ProcessCommand(buffer, logLines) = 50 Then
                                     'Failure in ASGN comm
@@ -439,6 +447,10 @@ Namespace Asap3ChannelSync
                                 End If
                                 Array.Resize(buffer, 65535)
                                 received = 0
+                                If remainder.Length > 0 Then
+                                    Array.Copy(remainder, 0, buffer, 0, remainder.Length)
+                                    received = remainder.Length
+                                End If
 
                             End If
 
@@ -452,7 +464,7 @@ Namespace Asap3ChannelSync
 
                 End If
 
-            Catch ex As SocketException
+            Catch ex As Exception
                 CalneZa.CommonModuleAC.SuperDebugPrint("COM ERROR : " & ex.Message)
             Finally
                 Try
