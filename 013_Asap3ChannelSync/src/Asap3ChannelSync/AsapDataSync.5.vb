@@ -315,6 +315,7 @@ Partial Module AsapDataSync
                         selectedID = descrizionitabelle.My_Record(0).Item("ID")
                         selectedAddress = ValEsa(descrizionitabelle.My_Record(0).Item("Address"))
                     Else
+                        descrizionitabelle.Dispose()
                         FailedCalibrationMemoryMap = False
                         Exit Sub
                     End If
