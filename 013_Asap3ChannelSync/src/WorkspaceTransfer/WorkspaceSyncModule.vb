@@ -48,12 +48,13 @@ Module WorkspaceSyncModule
             ' The state is stored as a number and turned back into a state by NumeroInWindowState
             ' on import.
             drw.Item("WindowState") = WindowStateInNumero(Asap3MainForm.WindowState)
-            drw.Item("Left") = Asap3MainForm.Left
+            Dim rb As System.Drawing.Rectangle = If(Asap3MainForm.WindowState = System.Windows.Forms.FormWindowState.Normal, Asap3MainForm.Bounds, Asap3MainForm.RestoreBounds)
+            drw.Item("Left") = rb.Left
             ' Right and Bottom are saved instead of a size. Import derives the size, e.g. Left 100
             ' and Right 900 give Width 800.
-            drw.Item("Right") = Asap3MainForm.Right
-            drw.Item("Top") = Asap3MainForm.Top
-            drw.Item("Bottom") = Asap3MainForm.Bottom
+            drw.Item("Right") = rb.Right
+            drw.Item("Top") = rb.Top
+            drw.Item("Bottom") = rb.Bottom
             .Rows.Add(drw)
         End With
         '---------------Devices
