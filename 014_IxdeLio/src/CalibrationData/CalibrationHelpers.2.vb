@@ -173,7 +173,7 @@ Partial Module CalibrationHelpers
                         If StructTemp(group_Index).nome(1) = "" Then
                             For b = 2 To 10
                                 If Not StructTemp(group_Index).nome(b) = "" Then
-                                    StructTemp(1).nome(b) = StructTemp(group_Index).nome(b)
+                                    StructTemp(group_Index).nome(1) = StructTemp(group_Index).nome(b)
                                     Exit For
                                 End If
                             Next
