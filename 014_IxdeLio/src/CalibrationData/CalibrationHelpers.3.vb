@@ -349,6 +349,7 @@ Partial Module CalibrationHelpers
                 End If
 
                 Dim cnt As Integer = z1(i).EndIndex - z1(i).StartIndex + 1
+                If cnt < 1 Then Continue For
                 Dim newarry(0 To cnt - 1) As String
                 Array.ConstrainedCopy(y, z1(i).StartIndex, newarry, 0, cnt)
 
@@ -464,6 +465,7 @@ Partial Module CalibrationHelpers
                         ' IDs match case-insensitively. Missing rows are copied column by column
                         ' by name, so every Groups column must also exist in CalibrationGroups.
                         For j = 0 To t2.Rows.Count - 1
+                            If t2.Rows(j).RowState = DataRowState.Deleted Then Continue For
                             If String.Compare(tname, CStr(t2.Rows(j).Item("ID")), True) = 0 Then
                                 trovato = True
                                 Exit For
@@ -519,6 +521,7 @@ Partial Module CalibrationHelpers
                     ChangeTracker.CalibrationSession.IsChanged = True
                     ChangeTracker.CalibrationSession.ChangeLog = ChangeTracker.CalibrationSession.ChangeLog & vbCrLf & "empty record Groups"
                     x1 = True
+                    Exit For
                 Else
 
                     'cerco le duplicazioni
