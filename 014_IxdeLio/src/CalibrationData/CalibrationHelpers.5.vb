@@ -63,7 +63,7 @@ Namespace CalibrationData
                 If t.Columns.Contains("CalibrationTypeID") = False Then Continue For
                 If t.TableName = "CalibrationScalings" Then Continue For
 
-                For Each r1 As DataRow In t.Rows
+                For Each r1 As DataRow In t.Select()
 
                     ' Reading a field of a Deleted row throws, so rows already marked for deletion
                     ' are skipped.
@@ -280,6 +280,8 @@ Namespace CalibrationData
                         ' They take a fixed 2-byte size and skip the generic byte/bit and axis
                         ' fields.
                         Case 12 To 19, 22 To 29
+
+                            Authority_Pro = False
 
                             RowPos += 1
                             ParaDes(RowPos).Key = "ID"
