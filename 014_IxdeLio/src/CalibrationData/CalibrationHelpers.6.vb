@@ -273,9 +273,9 @@ ScegliFile:
 
                                 Dim QC As Double
 
-                                ' When both words are zero, both values become 0 and no division
-                                ' is done.
-                                If ZN = 0 And DB = 0 Then
+                                ' When the divisor word is zero, both values become 0 and no
+                                ' division is done.
+                                If ZN = 0 Then
                                     QC = 0
                                 Else
                                     ' QC scales DB by 15,000,000 over ZN·2^DC·ZN2. With ZN 1000,
@@ -285,7 +285,7 @@ ScegliFile:
 
                                 Dim QD As Double
 
-                                If ZN = 0 And DB = 0 Then
+                                If ZN = 0 Then
                                     QD = 0
                                 Else
                                     ' 3,840,000,000 is 256 × 15,000,000, so QD sits 256 DB counts
