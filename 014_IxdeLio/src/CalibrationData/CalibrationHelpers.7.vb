@@ -289,9 +289,9 @@ Partial Module CalibrationHelpers
         extraOffset = 0
         extraFactor = 1
         ' Example: counts 0..255 and real 0..100 give gain 100/255 ≈ 0.392 and offset 0. Offset is
-        ' always minReal, whatever minValueCount is.
+        ' minReal less gain times minValueCount.
         gain = (diffRealValue) / (diffCountValue)
-        offset = minReal
+        offset = minReal - gain * minValueCount
     End Sub
 
     Public Sub BuildDescriptionLine(ByVal Nome$, ByVal pVerTab00CSV As List(Of String), objDecriptor As CalneZa.OggettoDescrittoreClass, ByRef pRigaDescription As String())
