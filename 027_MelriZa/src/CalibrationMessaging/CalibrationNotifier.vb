@@ -307,6 +307,7 @@ Module CalibrationNotifier
             copyData.dwData = IntPtr.Zero
             copyData.lpData = dataPointer
             CalneZa.MessageModule.SuperSendMessageCopy(hWnd, 74, wParam + 3, copyData)
+            Runtime.InteropServices.Marshal.FreeCoTaskMem(dataPointer)
         End If
     End Sub
     'Fine x modifica manuale stringa calibrazione
