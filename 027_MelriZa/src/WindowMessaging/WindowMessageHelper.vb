@@ -428,6 +428,7 @@ Module WindowMessageHelper
             ' COPYDATASTRUCT. wParam carries e offset by 3, and the receiving window reads it with
             ' that same offset.
             CalneZa.MessageModule.SuperSendMessageCopy(ProcWHND, 74, e + 3, cd)
+            Marshal.FreeCoTaskMem(cp)
 
 
         End If
