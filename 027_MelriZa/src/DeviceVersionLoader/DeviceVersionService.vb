@@ -86,15 +86,15 @@ Namespace DeviceVersionLoader
                 ' Of the rows with CalibrationType=1, the one with the lowest Counter supplies
                 ' both addresses.
                 Dim calibrationRows() As DataRow = memoryMapData.Tables("MemoryMap").Select("CalibrationType=1", "Counter ASC")
-                If CStr(calibrationRows(0)("XA_DefaultStatusAddress")) <> "" Then
-                    App.DeviceStatus.CalibrationTools.CalibrationObjectGuid = CStr(calibrationRows(0)("XA_DefaultStatusAddress"))
+                If calibrationRows(0)("XA_DefaultStatusAddress").ToString <> "" Then
+                    App.DeviceStatus.CalibrationTools.CalibrationObjectGuid = calibrationRows(0)("XA_DefaultStatusAddress").ToString
                 Else
                     App.DeviceStatus.CalibrationTools.CalibrationObjectGuid = ""
                 End If
                 ' An empty XA_EnableAddress leaves CalibrationSourceDevice empty, which
                 ' ReadStaticTableAddress reports as an error.
-                If CStr(calibrationRows(0)("XA_EnableAddress")) <> "" Then
-                    App.DeviceStatus.CalibrationTools.CalibrationSourceDevice = CStr(calibrationRows(0)("XA_EnableAddress"))
+                If calibrationRows(0)("XA_EnableAddress").ToString <> "" Then
+                    App.DeviceStatus.CalibrationTools.CalibrationSourceDevice = calibrationRows(0)("XA_EnableAddress").ToString
                 Else
                     App.DeviceStatus.CalibrationTools.CalibrationSourceDevice = ""
                 End If
