@@ -10,8 +10,9 @@ Public Class ECTServerNode
         '   Check if the device (AC/Laptop) with server program is connected.
 
         Try
-            Dim pingSender As New System.Net.NetworkInformation.Ping()
-            Dim replyStatus As System.Net.NetworkInformation.IPStatus = pingSender.Send(ip, 500).Status
+            Using pingSender As New System.Net.NetworkInformation.Ping()
+                Dim replyStatus As System.Net.NetworkInformation.IPStatus = pingSender.Send(ip, 500).Status
+            End Using
         Catch
         End Try
 
