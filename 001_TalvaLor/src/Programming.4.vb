@@ -438,8 +438,7 @@ Partial Public Class Programming
                 Indice2 = -1
                 Indice1 = -1
 
-                ' This branch does not check that the file exists first, so a missing file throws
-                ' here instead of returning False.
+                If Not File.Exists(FileBinario) Then Return Rit
                 DatiFile = File.ReadAllBytes(FileBinario)
                 Dim LunghezzaFile As Integer = DatiFile.Length
                 ' An odd-length file gets one zero byte added so the data sent has an even length.
