@@ -624,20 +624,21 @@ Partial Public Class Programming
                 LanciaPseudoProgrammerOAltro = ProgramExecProcess(PP_File, pseudo_param)
             End If
         Else
-            ' Placeholders are substituted into the field itself, so a later call finds this
-            ' call's values instead of {l}, {s} and {sb}. "{s}" does not match inside "{sb}", so
-            ' the order of the three replacements does not matter.
+            ' The replaced text goes into a local copy, so the public field keeps its placeholders
+            ' for later calls. "{s}" does not match inside "{sb}", so the order of the three
+            ' replacements does not matter.
+            Dim parametri_app As String = ""
             If ExternalApplication_Parameters IsNot Nothing Then
-                ExternalApplication_Parameters = Replace(ExternalApplication_Parameters, "{l}", Lingua_abbreviata(LanguageCode))
-                ExternalApplication_Parameters = Replace(ExternalApplication_Parameters, "{s}", FileFinaleOriginale)
-                ExternalApplication_Parameters = Replace(ExternalApplication_Parameters, "{sb}", FileFinaleBinario)
+                parametri_app = Replace(ExternalApplication_Parameters, "{l}", Lingua_abbreviata(LanguageCode))
+                parametri_app = Replace(parametri_app, "{s}", FileFinaleOriginale)
+                parametri_app = Replace(parametri_app, "{sb}", FileFinaleBinario)
             Else
                 ExternalApplication_Parameters = ""
             End If
 
             ' With no external application set, nothing runs and 1 is returned.
             If ExternalApplication IsNot Nothing Then
-                LanciaPseudoProgrammerOAltro = ProgramExecProcess(ExternalApplication, ExternalApplication_Parameters)
+                LanciaPseudoProgrammerOAltro = ProgramExecProcess(ExternalApplication, parametri_app)
             End If
 
         End If
