@@ -187,7 +187,7 @@ Partial Public Class Programming
                             If tabMemoryMap.Columns.Contains("ExtApp_FileName") = True Then
                                 If StringaNonNull(foundRale(0), "ExtApp_FileName") <> "" Then
                                     ExternalApplication = BriraLix.TranslatedFileName(foundRale(0)("ExtApp_FileName"))
-                                    ExternalApplication_Parameters = foundRale(0)("ExtApp_Parameters")
+                                    ExternalApplication_Parameters = StringaNonNull(foundRale(0), "ExtApp_Parameters")
                                     ' "{d}" in the parameter string is replaced with the full
                                     ' path of the target device file. For example, "-d {d}"
                                     ' becomes "-d " followed by that path.
@@ -244,7 +244,7 @@ Partial Public Class Programming
                                 If tabMemoryMap.Columns.Contains("ExtApp_FileName") = True Then
                                     If StringaNonNull(foundRale(0), "ExtApp_FileName") <> "" Then
                                         ExternalApplication = BriraLix.TranslatedFileName(foundRale(0)("ExtApp_FileName"))
-                                        ExternalApplication_Parameters = foundRale(0)("ExtApp_Parameters")
+                                        ExternalApplication_Parameters = StringaNonNull(foundRale(0), "ExtApp_Parameters")
                                         ExternalApplication_Parameters = Replace(ExternalApplication_Parameters, "{d}", NomeCompletoFileDeviceTarget)
 
                                         ExternalApplicationIsPseudoprogrammer = False
@@ -598,6 +598,7 @@ salta:
 
                         '   uscita con il tasto ESC
                         If (GetKeyState(&H1B) And &H8000) <> 0 Then
+                            RisultatoProgramming = ERRORE_Errore_in_ricezione_ENQ
                             Exit Do
                         End If
 
