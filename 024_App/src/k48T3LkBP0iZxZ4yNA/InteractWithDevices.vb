@@ -133,10 +133,9 @@ Module InteractWithDevices
                 OkCanPrgAddingMethod = True
                 If buildclass.Tables("PrgProgrammerHeader").Columns.Contains("KernelID") Then
                     ' KernelID is stored as the CAN ID minus 80. For example, KernelID 3 gives 83
-                    ' ("0x53") and an answer ID of "0x7a3". KernelID 16 or more adds a third hex
-                    ' digit ("0x7a10").
+                    ' ("0x53") and an answer ID of "0x7a3".
                     autoaddress = CInt(Val(buildclass.Tables("PrgProgrammerHeader").Rows(0)("KernelID"))) + 80
-                    askidfrombaseaddress = "0x7a" & Hex(buildclass.Tables("PrgProgrammerHeader").Rows(0)("KernelID"))
+                    askidfrombaseaddress = "0x" & Hex(&H7A0 + CInt(Val(buildclass.Tables("PrgProgrammerHeader").Rows(0)("KernelID")))).ToLower
                 End If
             Else
                 OkCanPrgAddingMethod = False
