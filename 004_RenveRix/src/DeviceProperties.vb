@@ -103,9 +103,8 @@ Public Module DeviceProperties
                 If LocalDataSet.Tables("PrgProgrammerHeader").Columns.Contains("KernelID") Then
                     ' Example: KernelID 2 gives 82, which becomes "0x52" at the later default.
                     AskBaseCANIdKernel = CInt(Val(LocalDataSet.Tables("PrgProgrammerHeader").Rows(0)("KernelID"))) + 80
-                    ' KernelID 3 gives "0x7a3". A KernelID of 16 or more adds digits, e.g. 16
-                    ' gives "0x7a10".
-                    Kernel_CAN_Id = "0x7a" & Hex(LocalDataSet.Tables("PrgProgrammerHeader").Rows(0)("KernelID"))
+                    ' KernelID 3 gives "0x7a3".
+                    Kernel_CAN_Id = "0x" & Hex(&H7A0 + CInt(Val(LocalDataSet.Tables("PrgProgrammerHeader").Rows(0)("KernelID")))).ToLower
                 End If
             Else
                 ' Applies only when there is no PrgProgrammerHeader table.
