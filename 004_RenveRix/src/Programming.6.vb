@@ -420,11 +420,11 @@ Partial Public Class Programming
                             ' start of 98304 give an offset of 32768.
                             Dim offset As Integer = CInt(AdrStartTab - AdrStartBin)
                             For t1 As Integer = 0 To bytesNumTab - 1
-                                ' The first test keeps writes inside the binary's length. The
+                                ' The first test keeps writes inside the binary's addresses. The
                                 ' second stops once the converted calibration runs out of bytes
                                 ' before the table span ends. Binary bytes past that point are
                                 ' left unchanged.
-                                If t1 + AdrStartTab <= AdrStartBin + TotalBytesFile - 1 Then
+                                If t1 + AdrStartTab >= AdrStartBin And t1 + AdrStartTab <= AdrStartBin + TotalBytesFile - 1 Then
                                     'Evita di scrivere nell'immagine fuori dal buffer allocato
                                     If t1 < BuffoneTab.Length Then
                                         BuffoneBin(offset + t1) = BuffoneTab(t1)
@@ -487,11 +487,11 @@ ErroreChiudiFileEesci:
             End If
         End If
 
-        ' The header is accepted in two cases. One is when no header offset is configured; the
-        ' ByRef addresses are then left as the caller passed them. The other is when every range
+        ' The header is accepted in two cases. One is when no header offset and no map file are
+        ' configured; the ByRef addresses are then left as the caller passed them. The other is when every range
         ' read has stop above start and a span under 1048576 (1 MiB). Start 0 with stop 1048575
         ' still passes.
-        If Indirizzo_interno_a_file <= 0 Or (Trim(NomeFileTab) <> "" And AdrStopBin > AdrStartBin And AdrStopBin - AdrStartBin < 1024 * 1024 And AdrStopTab > AdrStartTab And AdrStopTab - AdrStartTab < 1024 * 1024) Or (Trim(NomeFileTab) = "" And AdrStopBin > AdrStartBin And AdrStopBin - AdrStartBin < 1024 * 1024) Then
+        If (Indirizzo_interno_a_file <= 0 And Trim(NomeFileTab) = "") Or (Indirizzo_interno_a_file > 0 And Trim(NomeFileTab) <> "" And AdrStopBin > AdrStartBin And AdrStopBin - AdrStartBin < 1024 * 1024 And AdrStopTab > AdrStartTab And AdrStopTab - AdrStartTab < 1024 * 1024) Or (Trim(NomeFileTab) = "" And AdrStopBin > AdrStartBin And AdrStopBin - AdrStartBin < 1024 * 1024) Then
             ' 2) Test del file programma.tab da scrivere
             '    Dovrebbe essere possibile leggere il file per intero,
             '    i campi header devono essere validi.
