@@ -3614,6 +3614,7 @@ finemessaggio:
                 ' Any failure in the send is swallowed, so a missing or failing receiver never
                 ' stops the edit.
                 Call CalneZa.MessageModule.SuperSendMessageCopy(cippato, CalneZa.MessageModule.WM_COPYDATA, CustomBase + Me.AppID, CopyDataStruct)
+                Marshal.FreeCoTaskMem(lpBuffer)
             End If
         Catch ex As Exception
             'nop
