@@ -174,6 +174,9 @@ Public Class DeviceLibraryTests
             Assert.Equal(10, cal.limiticalcolati(23))
             Assert.Equal((500 - 100) / 10, cal.limiticalcolati(14))
             Assert.Equal(-100 / 10, cal.limiticalcolati(24))
+            ' A descriptor without groups loads too: its objects simply join none.
+            ds.Tables.Remove("Groups")
+            Assert.True(cal.Leggi_descrittore_dtb(False, True, Nothing, "ALL", ds, "CAL1", 0, True))
         End Using
     End Sub
 

@@ -34,6 +34,7 @@ Public Class EcuClientTests
         Assert.True(client.SCO_ChiudiServerComunicazione())
         ' Once closed, reads fail instead of giving stale bytes.
         Assert.Equal(CShort(-1), client.SCO_ReadCAN_ArrayBytes_Versioni(True, device, &H2000UL, read, 5))
+        Assert.False(client.SCO_ReadNBytesCAN(True, device, &H2000UL, 5, read))
     End Sub
 
     <Fact>
