@@ -188,7 +188,9 @@ namespace bravelia.ASAP2.XCP
                     continue;
                 object value = property.GetValue(defined);
                 object unset = property.PropertyType.IsValueType ? System.Activator.CreateInstance(property.PropertyType) : null;
-                property.SetValue(this, value == null || value.Equals(unset) ? property.GetValue(src) : value);
+                value = value == null || value.Equals(unset) ? property.GetValue(src) : value;
+                // Arrays such as the protocol layer's timings are copied, not shared with the source.
+                property.SetValue(this, value is System.Array array ? array.Clone() : value);
             }
         }
 
