@@ -234,6 +234,41 @@ public class BraveliaTests
         }
     }
 
+    // The second conversion's formula is the first one's inverse, and its own inverse is written
+    // differently, so it must be compiled on its own.
+    [Fact]
+    public void A2lFormulaThatIsAnotherFormulasInverseKeepsItsOwnInverse()
+    {
+        string file = Path.Combine(Path.GetTempPath(), "bravelia_" + Guid.NewGuid().ToString("N") + ".a2l");
+        File.WriteAllText(file, string.Join("\n",
+            "/begin PROJECT P \"\" /begin MODULE M \"\" /begin MOD_PAR \"\" /end MOD_PAR",
+            "  /begin COMPU_METHOD CMA \"\" FORM \"%6.2\" \"V\" /begin FORMULA \"X1*2\" FORMULA_INV \"X1/2\" /end FORMULA /end COMPU_METHOD",
+            "  /begin COMPU_METHOD CMB \"\" FORM \"%6.2\" \"V\" /begin FORMULA \"X1/2\" FORMULA_INV \"2*X1\" /end FORMULA /end COMPU_METHOD",
+            "  /begin MEASUREMENT M1 \"\" UWORD CMA 0 0 0 100 ECU_ADDRESS 0x100 /end MEASUREMENT",
+            "  /begin MEASUREMENT M2 \"\" UWORD CMB 0 0 0 100 ECU_ADDRESS 0x102 /end MEASUREMENT",
+            "/end MODULE /end PROJECT"));
+        using (var parser = new A2LParser())
+        {
+            Assert.True(parser.parse(file));
+            A2LCOMPU_METHOD half = parser.Project.MeasDict["M2"].RefCompuMethod;
+            Assert.Equal(8.0, half.ToPhysical(16), 6);
+            Assert.Equal(16.0, half.ToRaw(DATA_TYPE.UWORD, 8), 6);
+        }
+    }
+
+    // A record layout's own ALIGNMENT keyword wins over the module's MOD_COMMON alignment.
+    [Fact]
+    public void A2lRecordLayoutAlignmentOverridesTheModuleAlignment()
+    {
+        string file = MakeA2l("    /begin RECORD_LAYOUT RL_PACKED ALIGNMENT_WORD 1 FNC_VALUES 1 UWORD COLUMN_DIR DIRECT /end RECORD_LAYOUT");
+        using (var parser = new A2LParser())
+        {
+            Assert.True(parser.parse(file));
+            Assert.Equal(2, parser.Project.RecLayDict["RL_UWORD"].GetAlignment(DATA_TYPE.UWORD));
+            Assert.Equal(1, parser.Project.RecLayDict["RL_PACKED"].GetAlignment(DATA_TYPE.UWORD));
+        }
+    }
+
     // MDF 4 with two channel groups in one data group told apart by a 1-byte record id (unsorted),
     // the records zipped in a DZ block.
     [Fact]
