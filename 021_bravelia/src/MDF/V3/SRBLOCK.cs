@@ -72,9 +72,9 @@ namespace bravelia.MDF.V3
             bw.BaseStream.Position += BlockSize;
 
             long currentPos2 = bw.BaseStream.Position;
-            // The next sample reduction block is expected directly after this one. For the last
-            // block, the link is left as it was.
-            if (!isLast) _nextBlockLink = (uint)currentPos2;
+            // The next sample reduction block is expected directly after this one. The last block
+            // links to nothing.
+            _nextBlockLink = isLast ? 0 : (uint)currentPos2;
 
             bw.BaseStream.Position = currentPos;
 
