@@ -94,8 +94,8 @@ namespace bravelia.MDF.V4
 
             var pos = bw.BaseStream.Position;
             // The next link points just past the comment, where the caller is expected to write
-            // the next FH block; the last block keeps its existing link.
-            if (!isLast) { _fhNext = pos; }
+            // the next FH block; the last block links to nothing.
+            _fhNext = isLast ? 0 : pos;
             bw.BaseStream.Position = currPos;
 
             _ = base.writeBlock(bw, isLast);
