@@ -141,6 +141,21 @@ public class BraveliaTests
         }
     }
 
+    // The header's start angle and distance follow its timestamp flags and one reserved byte.
+    [Fact]
+    public void Mdf4HeaderStartAngleAndDistanceAreRead()
+    {
+        string file = MakeMdf4(false);
+        using (var w = new BinaryWriter(File.OpenWrite(file)))
+            Put(w, 150, (byte)3, (byte)0, 1.5, 250.0);
+        using (MDFReader mdf = MDFReader.open(file, null))
+        {
+            var header = (bravelia.MDF.V4.HDBLOCKV4)mdf.Header;
+            Assert.Equal(1.5, header.StartAngle);
+            Assert.Equal(250.0, header.StartDistance);
+        }
+    }
+
     [Fact]
     public void DamagedMdfHeaderIsRefused()
     {
