@@ -744,8 +744,6 @@ namespace ZentaRio
             // One offset, taken from the main part, is applied to both sides. This keeps any
             // alignment already applied between the two logs.
             double dateOffset = this.overviewChart.ViewXY.XAxes[0].DateTimeToAxisValue(this.mainLogPart.DataInizioParte);
-            // A failure while shifting either side is ignored, and the axes remain date-typed
-            // anyway.
             try
             {
                 this.OffsettaGrafico(dateOffset, CommonEnums.SIDE.MAIN);
@@ -754,8 +752,10 @@ namespace ZentaRio
                     this.OffsettaGrafico(dateOffset, CommonEnums.SIDE.COMPARE);
                 }
             }
-            catch (Exception)
+            catch (Exception ex1)
             {
+                CommonModuleAC.SuperDebugPrint(ex1.Message);
+                dateOffset = 0.0;
             }
             this.ResetFullView(this.ChartCount == 2);
             // The cursors are shifted by the same amount as the data so they stay on the same
