@@ -11,8 +11,8 @@ public class ChartingToolTests
 {
     static string TempFile(string ext) => Path.Combine(Path.GetTempPath(), "charting-" + Guid.NewGuid().ToString("N") + ext);
 
-    // A two-channel MDF 3 log of three samples, written by the tool's own MDF writer.
-    static string WriteMdfLog()
+    // A two-channel MDF 3 log of three samples (or of the given ones), written by the tool's own MDF writer.
+    static string WriteMdfLog(double[] times = null, double[,] values = null)
     {
         var channels = new DataTable();
         channels.Columns.Add("Name");
@@ -23,7 +23,7 @@ public class ChartingToolTests
         var warnings = new List<string>();
         var messages = new List<string>();
         var writer = new MDFWriter(file, "bench run", 0.2, new DateTime(2026, 12, 16, 10, 30, 0), 0, channels, null, null, new List<BandClass>());
-        Assert.True(writer.Write(ref warnings, ref messages, new[] { 0.0, 0.1, 0.2 }, new double[,] { { 800, 900, 1000 }, { 20, 21.5, 23 } }));
+        Assert.True(writer.Write(ref warnings, ref messages, times ?? new[] { 0.0, 0.1, 0.2 }, values ?? new double[,] { { 800, 900, 1000 }, { 20, 21.5, 23 } }));
         return file;
     }
 
@@ -127,6 +127,38 @@ public class ChartingToolTests
                 var mainChart = (Arction.WinForms.Charting.LightningChartUltimate)Member("mainChart");
                 Assert.Equal(2000, mainChart.ViewXY.YAxes[(int)Member("GetAssignedYAxisIndex", mainChart, guid)].Maximum);
                 Assert.Equal("2000", row.Cells["MaximumC"].Value);
+            }
+            finally
+            {
+                chart.StopWorker2();
+            }
+        }
+    }
+
+    [Fact]
+    public void ToConstantSamplingRateKeepsTheSamplesOfA600HzLog()
+    {
+        // 600 samples a second become 500 (a 2 ms step): each new point takes the sample within a
+        // millisecond of it (k * k at k / 600 s).
+        var times = new double[12];
+        var values = new double[2, 12];
+        for (int k = 0; k < 12; k++) { times[k] = k / 600.0; values[0, k] = k * k; values[1, k] = 20; }
+        Assert.True(Open(WriteMdfLog(times, values), out var sessions, out _));
+        using (var form = new Form())
+        using (var progress = new ProgressBar())
+        {
+            var chart = new ZentaRio.EFIChart(0, ZentaRio.EFIChart.ChartMode.FILEMODE, form, null, new DorroLio.EvmeLor(), progress);
+            form.Controls.Add(chart);
+            try
+            {
+                Assert.True(chart.LoadPartData(form, sessions[0], 0, sessions[0].parti[0], 0, CommonEnums.SIDE.MAIN, false));
+                chart.SetAllSeriesVisible(true);
+                Assert.True(chart.ConvertToConstantSamplingRate());
+                var mainChart = (Arction.WinForms.Charting.LightningChartUltimate)typeof(ZentaRio.EFIChart).GetField("mainChart", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(chart);
+                string guid = null;
+                foreach (string g in chart.SeriesData.GetACopyOfPrivateDictionary().Keys)
+                    if (chart.SeriesData.GetChannelFactoryName(g) == "EngineSpeed") guid = g;
+                Assert.Equal(new double[] { 0, 1, 4, 9, 25, 36, 49, 64, 81, 121 }, chart.GetYValuesFromGUID(mainChart, guid));
             }
             finally
             {
