@@ -93,6 +93,12 @@ public class ChartingToolTests
                 string[] lines = File.ReadAllLines(csv);
                 Assert.Equal("Time;EngineSpeed;CoolantTemperature", lines[0].Trim('\uFEFF', ' '));
                 Assert.Equal(new[] { "0;800;20", "0.1;900;21.5", "0.2;1000;23" }, new[] { lines[1].Trim(), lines[2].Trim(), lines[3].Trim() });
+                // Zoomed in between two samples, the view holds none: the MDF export writes nothing (it threw).
+                var mainChart = (Arction.WinForms.Charting.LightningChartUltimate)typeof(ZentaRio.EFIChart).GetField("mainChart", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(chart);
+                mainChart.ViewXY.XAxes[0].SetRange(0.12, 0.18);
+                string mdf = TempFile(".MDF");
+                Assert.Equal(mdf, chart.ExportToMDFFile(mdf, true));
+                Assert.False(File.Exists(mdf));
             }
             finally
             {
