@@ -799,8 +799,10 @@ namespace EvteLio
 
 						ShowRecord(aD);
 					}
-					catch
+					catch (Exception ex)
 					{
+						chart.SuperPostSeriesChange();
+						CalneZa.CommonModuleAC.SuperDebugPrint(ex.Message);
 					}
 				}
 			}
@@ -871,7 +873,8 @@ namespace EvteLio
 
 		private void OnRecordKeyDown(object sender, KeyEventArgs e)
 		{
-			OpenSelectedRecord();
+			if (e.KeyCode == Keys.Enter)
+				OpenSelectedRecord();
 		}
 
 		private void LaunchChartingTool(string fileName)
