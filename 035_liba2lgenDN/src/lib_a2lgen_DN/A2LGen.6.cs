@@ -20,6 +20,7 @@ namespace lib_a2lgen_DN
             String Comment;
             String INDENT = ChangeIndent(0);
 
+            int start = output.Length;
             output.Append(INDENT)
                 .Append("/begin COMPU_METHOD ");
 
@@ -81,9 +82,9 @@ namespace lib_a2lgen_DN
                     warnings.Append("Var_ScalingID >").Append(p.RecordLayout).Append("< not found!!! Variable name : ").Append(p.Name).Append(StaticClass.ErrorLineEnd);
                     errorCount++;
 
-                    // This return comes after "/begin COMPU_METHOD" and the method body are
-                    // written but before the matching "/end COMPU_METHOD". Nothing more is written
-                    // for this record.
+                    // The lines already written for this record are removed, and nothing more is
+                    // written for it.
+                    output.Length = start;
                     return;
                 }
 
@@ -206,8 +207,9 @@ namespace lib_a2lgen_DN
                 warnings.Append("Shared Axis >").Append(p.XAxisName).Append("< not found!!!").Append(StaticClass.ErrorLineEnd);
                 errorCount++;
 
-                // Returning here means neither axis is written, along with the IF_DATA blocks and
-                // "/end CHARACTERISTIC".
+                // The record written so far is removed, so neither axis nor the IF_DATA blocks
+                // are written.
+                output.Length = start;
                 return;
             }
 
@@ -299,7 +301,8 @@ namespace lib_a2lgen_DN
                 warnings.Append("Shared Axis >").Append(p.Tag).Append("< not found!!!").Append(StaticClass.ErrorLineEnd);
                 errorCount++;
 
-                // At this point the first AXIS_DESCR has already been written and closed.
+                // The record written so far, the first AXIS_DESCR included, is removed.
+                output.Length = start;
                 return;
             }
             axis = sharedAxes.SharedAxes[loc.FactoryName];
