@@ -15,6 +15,7 @@ public partial class A2LGen
   {
     string p, q = "", r;
     string s = ChangeIndent(0);
+    int start = output.Length;
     output.Append(s).Append( "/begin COMPU_METHOD ");
     output.Append(o.Name).Append(".val.CONV \"Conversione valori\"").Append(StaticClass.NewLine);
     ScalingEntry u = default;
@@ -43,12 +44,13 @@ public partial class A2LGen
       output.Append(s).Append("\t").Append( "COEFFS").Append( StaticClass.NewLine);
       output.Append(s).Append("\t").Append( "0").Append( StaticClass.NewLine);
       u.Id = o.RecordLayout;
-      // A missing scaling stops the method here after logging a warning and counting an error, so
-      // nothing further is written for this map.
+      // A missing scaling stops the method here after logging a warning and counting an error; the
+      // lines already written for this map are removed, and nothing further is written.
       if (!scalingList.ScalingsById.ContainsKey(u.Id)) {
         warnings.Append("Var_ScalingID >").Append(o.RecordLayout).Append( "< not found!!! Variable name : ");
         warnings.Append(o.Name).Append( StaticClass.NewLine);
         errorCount++;
+        output.Length = start;
         return;
       }
       t = scalingList.ScalingsById[u.Id];
@@ -94,6 +96,7 @@ public partial class A2LGen
         warnings.Append("BreakPoint1_ScalingID >").Append(o.BkpXScalingId).Append( "< not found!!! Variable name : ");
         warnings.Append(o.Name).Append( StaticClass.NewLine);
         errorCount++;
+        output.Length = start;
         return;
       }
       v = t = scalingList.ScalingsById[u.Id];
@@ -134,6 +137,7 @@ public partial class A2LGen
         warnings.Append("BreakPoint2_ScalingID >").Append(o.Source).Append( "< not found!!! Variable name : ");
         warnings.Append(o.Name).Append(StaticClass.NewLine);
         errorCount++;
+        output.Length = start;
         return;
       }
       w = t = scalingList.ScalingsById[u.Id];
