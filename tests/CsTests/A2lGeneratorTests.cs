@@ -118,5 +118,8 @@ public class A2lGeneratorTests
         Assert.Equal("Check error log file for details!!!", message);
         Assert.Contains("Var_ScalingID >NO_SUCH_SCALING< not found!!! Variable name : idle_target", File.ReadAllText(Path.Combine(Path.GetDirectoryName(a2l), "ENGINE_error.log")));
         Assert.DoesNotContain("/begin CHARACTERISTIC idle_target", File.ReadAllText(a2l));
+        // The value's conversion is not left open: every block begun is ended.
+        string text = File.ReadAllText(a2l);
+        Assert.Equal(Regex.Matches(text, @"/begin\b").Count, Regex.Matches(text, @"/end\b").Count);
     }
 }

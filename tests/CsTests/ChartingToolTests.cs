@@ -74,6 +74,13 @@ public class ChartingToolTests
     }
 
     [Fact]
+    public void SignedChannelNotByteAlignedKeepsItsValue()
+    {
+        // -100 as a 12-bit field that starts at bit 4 of its two bytes.
+        Assert.Equal(-100, CNBLOCK3.SignedBitExtracted(new byte[] { 0xC0, 0xF9 }, 12, 0, 4));
+    }
+
+    [Fact]
     public void ChartExportsItsShownChannelsToCsv()
     {
         Assert.True(Open(WriteMdfLog(), out var sessions, out _));

@@ -54,4 +54,18 @@ public class PropertyControlTests
         control.CheckGroupVisibility(GroupMain);
         Assert.False(grid.Rows[title].Visible);
     }
+
+    [Fact]
+    public void GroupTheUserCollapsedKeepsItsTitleWhenChanged()
+    {
+        var (control, grid, groups) = Build(true, true);
+        int title = groups[GroupMain].PropertyControlAssignedIndex;
+        // The user clicks the group's title, which collapses it.
+        typeof(PropertyControl).GetMethod("DataGridPropertyView_cellContentClick", BindingFlags.Instance | BindingFlags.NonPublic)
+            .Invoke(control, new object[] { grid, new DataGridViewCellEventArgs(1, title) });
+        Assert.False(grid.Rows[title + 1].Visible);
+
+        control.ChangeGroup(GroupMain, "Main settings");
+        Assert.True(grid.Rows[title].Visible);
+    }
 }
