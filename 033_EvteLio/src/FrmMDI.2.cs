@@ -505,13 +505,12 @@ namespace EvteLio
             {
                 MessageModule.SendDebugMessage(9, "WM set window state");
 
-                // The received flag is set before the value is read. If reading WParam fails, the
-                // earlier stored value is used.
+                // The received flag is set before the value is read.
                 ProjectLibrary.extern_pending_windowstate_received = true;
 
                 try
                 {
-                    ProjectLibrary.extern_pending_windowstate_val = Convert.ToInt32(m.WParam);
+                    ProjectLibrary.extern_pending_windowstate_val = m.WParam.ToInt32();
                 }
                 catch (Exception ex)
                 {
