@@ -168,6 +168,10 @@ Public Class MainMenuTests
         profiles.DeleteProfileFolder(profiles, profiles.ListaNomi)
         Assert.False(ProfileModule.TryGetProfileInfo("TESTE", "", 0))
         Assert.True(ProfileModule.TryGetProfileInfo("TESTF", "", 0))
+        ' An entry whose folder is gone leaves at the next sync, whatever its name.
+        ProfileModule.StoreProfileInfo("TEST[G]", "", 0)
+        ProfileModule.SyncProfilesWithFiles(Directory.GetDirectories(Path.Combine(start.DataDir, "USER")))
+        Assert.False(ProfileModule.TryGetProfileInfo("TEST[G]", "", 0))
     End Sub
 
     <Fact>
