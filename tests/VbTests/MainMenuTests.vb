@@ -237,6 +237,15 @@ Public Class MainMenuTests
         ZenteVexTests.Answered(Sub() CalibrationEditorModule.ReleaseEdit(edit, False), "", "")
         Assert.Empty(CalibrationEditorModule.Sessions)
         Assert.False(menu.Available)
+
+        ' A calibration above &H80000000 is undone as well.
+        edit.CalibrationStartAddress = &H80001000UL
+        CalibrationEditorModule.RegisterEdit(edit)
+        ZenteVexTests.EcuMemory(&H80001003L, 1, {9})
+        CalibrationEditorModule.RecordChange(edit, {New EvneZa.ModifiedByteInfo With {.offset = 3, .valueBefore = 7, .valueAfter = 9}})
+        menu.DropDownItems.OfType(Of ToolStripMenuItem).Single().DropDownItems(2).PerformClick()
+        Assert.Equal(7, ZenteVexTests.EcuMemory(&H80001003L, 1)(0))
+        ZenteVexTests.Answered(Sub() CalibrationEditorModule.ReleaseEdit(edit, False), "", "")
     End Sub
 
     ''' <summary>
