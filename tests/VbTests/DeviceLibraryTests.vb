@@ -80,6 +80,36 @@ Public Class DeviceLibraryTests
     End Sub
 
     <Fact>
+    Public Sub LineSettingsOfAnOlderDeviceAreBroughtUpToDate()
+        ' An older device keeps its bit rates in Short columns, and its table may hold no row yet.
+        Dim ds As New DataSet("ABC")
+        Dim lines As DataTable = ds.Tables.Add("CommunicationLineSettings")
+        For Each column As String In {"BitRate", "BitRate_Kernel", "Applied_BitRate", "Applied_BitRate_Kernel"}
+            lines.Columns.Add(column, GetType(Short))
+        Next
+        Dim app, kernel, appliedApp, appliedKernel As Integer, lineApp As String = "", lineKernel As String = "", modified As Boolean
+        Using list As New EvmeLor()
+            list.Carica_BitRate(ds, app, kernel, New List(Of String), lineApp, lineKernel, appliedApp, appliedKernel, modified)
+        End Using
+        Assert.True(modified)
+        Assert.Equal(1000, CInt(lines.Rows(0)("Applied_BitRate")))
+    End Sub
+
+    <Fact>
+    Public Sub MultiDeviceGivesOneRowForEachOfItsIds()
+        Dim devices As New DataTable("Devices")
+        devices.Columns.AddRange({New DataColumn("DeviceName"), New DataColumn("MultiDevice", GetType(Boolean)), New DataColumn("ChildrenCount", GetType(Integer)),
+                                  New DataColumn("ToEcu_App_CAN_Id"), New DataColumn("App_CAN_Id"), New DataColumn("ToEcu_App_CAN_Id_MultiDevice"), New DataColumn("App_CAN_Id_MultiDevice")})
+        ' The ids as typed, two spaces between the first two.
+        devices.Rows.Add("ABC", True, 0, "0x600", "0x580", "0x608  0x610", "0x588 0x590")
+        Using list As New EvmeLor()
+            Dim expanded As DataTable = list.ExpandWithMultiDevice(devices)
+            Assert.Equal({"ABC#0x608", "ABC#0x610"}, expanded.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("DeviceName"))))
+            Assert.Equal("0x590", CStr(expanded.Rows(1)("App_CAN_Id")))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ProfileSettingIsSavedAndReadBack()
         Dim found As Boolean
         Using tool As New EvmeLor()
@@ -109,6 +139,13 @@ Public Class DeviceLibraryTests
         Dim hexFile As String = Path.Combine(_data, "MAP.HEX")
         Assert.True(CalibrationModule.SalvaBuffer(&H1000UL, hexFile, buffer, 4, False, "", "MAP", msg))
         Assert.Contains(":04100000010203FFE7", File.ReadAllText(hexFile))
+        ' A row that crosses a 64 KB page is split, the page's record between its parts; one byte
+        ' above 64 KB gets its page record too.
+        Dim pageBytes As Byte() = Enumerable.Range(1, 16).Select(Function(b) CByte(b)).ToArray()
+        Assert.True(CalibrationModule.SalvaBuffer(&H1FFF8UL, hexFile, pageBytes, 4, False, "", "MAP", msg))
+        Assert.Equal({":020000040001F9", ":08FFF8000102030405060708DD", ":020000040002F8", ":08000000090A0B0C0D0E0F1094", ":00000001FF"}, File.ReadAllLines(hexFile))
+        Assert.True(CalibrationModule.SalvaBuffer(&H10000UL, hexFile, New Byte() {7}, 4, False, "", "MAP", msg))
+        Assert.Equal({":020000040001F9", ":0100000007F8", ":00000001FF"}, File.ReadAllLines(hexFile))
 
         Dim s19File As String = Path.Combine(_data, "MAP.S19")
         Assert.True(CalibrationModule.SalvaBuffer(&H1000UL, s19File, buffer, 2, False, "", "MAP", msg), msg)
