@@ -111,7 +111,7 @@ Partial Public Class EvmeLor
             Dim isIntegrityCheck As Boolean
             ' If the file has no Version row, myversion keeps its default field values and the
             ' file is still moved by them.
-            Dim myversion As VersionModule.MyVersion
+            Dim myversion As VersionModule.MyVersion = Nothing
             Dim validXml As Boolean = False
             Try
                 Me.MyReadXML_general(MyRemotableInterface, AlterParameter, dataset, filedb, isDatasetDirty, isIntegrityCheck)
