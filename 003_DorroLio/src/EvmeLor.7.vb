@@ -213,7 +213,7 @@ Partial Public Class EvmeLor
                     If StringaNonNull(RecordMemoryMap, "XA_LearnStartAddress") <> "" Then
                         Record.Item("LearnProg") = True
                     End If
-                    If CStr(RecordMemoryMap("XA_EnableAddress")) <> "" Then
+                    If StringaNonNull(RecordMemoryMap, "XA_EnableAddress") <> "" Then
                         Record.Item("LearnEnable") = True
                     End If
                 Next
