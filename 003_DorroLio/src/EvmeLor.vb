@@ -85,7 +85,7 @@ Partial Public Class EvmeLor
 
                 Dim bExists As Boolean = False
 
-                Dim dt As Date
+                Dim dt As Date = Nothing
 
                 Dim n_xml_files As Integer = 0
 
@@ -97,8 +97,8 @@ Partial Public Class EvmeLor
 
                 End Try
 
-                ' Any fname.*.XML archive accepts the folder without checking fcmp, so
-                ' CompleteName may name a missing file and dt keeps the default Date.
+                ' Any fname.*.XML archive accepts the folder. Where fcmp is missing too,
+                ' CompleteName names a missing file and dt keeps the default Date.
                 If n_xml_files > 0 Then
 
                     ' trovato almeno un file di archivio accettabile
@@ -108,6 +108,7 @@ Partial Public Class EvmeLor
                     If File.Exists(fcmp) Then
 
                         ' è andato tutto bene
+                        dt = FileDateTime(fcmp)
 
                     End If
 
