@@ -29,8 +29,8 @@ Partial Public Class EvmeLor
 #End Region
 
     ''' <summary>
-    ''' Returns True only when the file already exists or the template copy succeeds; errors are
-    ''' swallowed and give False.
+    ''' Returns True only when the file already exists, was converted from a matching .PDB file,
+    ''' or the template copy succeeds; errors are swallowed and give False.
     ''' </summary>
     Public Function CheckProfileDatabaseFileName(ByVal databaseFileName As System.String) As Boolean
         Dim rc As Boolean = False
@@ -66,6 +66,7 @@ Partial Public Class EvmeLor
                             ' The schema is written with the data so the column types survive a
                             ' reload.
                             destDataSet.WriteXml(databaseFileName, XmlWriteMode.WriteSchema)
+                            rc = True
                         End If
                     End If
 
