@@ -473,10 +473,10 @@ Partial Public Class frmDeviceChannel
                     ReDim arrIDAppMD(-1)
 
                     If bMultiDevice = True Then
-                        ' String.Split with no arguments splits on whitespace, so one grid row is
-                        ' added per listed ID.
-                        arrIDCanMD = CStr(AppContext.AppContext.DeviceCatalog.DevicesDataSet.Tables("Devices").Rows(IDDevice).Item("ToEcu_App_CAN_Id_MultiDevice")).Trim().Split()
-                        arrIDAppMD = CStr(AppContext.AppContext.DeviceCatalog.DevicesDataSet.Tables("Devices").Rows(IDDevice).Item("App_CAN_Id_MultiDevice")).Trim().Split()
+                        ' Each run of whitespace separates two IDs, so one grid row is added per
+                        ' listed ID.
+                        arrIDCanMD = System.Text.RegularExpressions.Regex.Split(CStr(AppContext.AppContext.DeviceCatalog.DevicesDataSet.Tables("Devices").Rows(IDDevice).Item("ToEcu_App_CAN_Id_MultiDevice")).Trim(), "\s+")
+                        arrIDAppMD = System.Text.RegularExpressions.Regex.Split(CStr(AppContext.AppContext.DeviceCatalog.DevicesDataSet.Tables("Devices").Rows(IDDevice).Item("App_CAN_Id_MultiDevice")).Trim(), "\s+")
 
                     End If
 
