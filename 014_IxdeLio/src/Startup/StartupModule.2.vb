@@ -298,7 +298,7 @@ Partial Module StartupModule
                 CorreggiUserName(CurrentUserName)
                 SetJalriRiaSettingRegistryValue("UserName", CurrentUserName)
             Else
-                If Not System.IO.Directory.Exists(Directory_Base_ECT() & "\USER\" & "\*.USR") Then
+                If System.IO.Directory.GetDirectories(Directory_Base_ECT() & "\USER\", "*.USR").Length = 0 Then
                     If Not System.IO.Directory.Exists(Directory_Base_ECT() & "\USER\DEFAULT.USR") Then
                         System.IO.Directory.CreateDirectory(Directory_Base_ECT() & "\USER\DEFAULT.USR")
                     End If
