@@ -381,6 +381,8 @@ Public Class MainMenuTests
                 chart.Show()
                 Application.DoEvents()
                 Assert.Equal(chart.Handle, ProcessAndWindowModule.FindProcessByStringBeginOfMainwindow("ECT Charting Tool"))
+                ' One that doesn't close (busy, or asking the user) doesn't hold the main menu's close.
+                Assert.True(Threading.Tasks.Task.Run(AddressOf WindowStateNotifier.WindowNotifier.CloseAllWindows).Wait(30000))
             End Using
         Finally
             tool.Kill()
