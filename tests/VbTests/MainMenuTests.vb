@@ -168,6 +168,10 @@ Public Class MainMenuTests
         profiles.DeleteProfileFolder(profiles, profiles.ListaNomi)
         Assert.False(ProfileModule.TryGetProfileInfo("TESTE", "", 0))
         Assert.True(ProfileModule.TryGetProfileInfo("TESTF", "", 0))
+        ' An entry whose folder is gone leaves at the next sync, whatever its name.
+        ProfileModule.StoreProfileInfo("TEST[G]", "", 0)
+        ProfileModule.SyncProfilesWithFiles(Directory.GetDirectories(Path.Combine(start.DataDir, "USER")))
+        Assert.False(ProfileModule.TryGetProfileInfo("TEST[G]", "", 0))
     End Sub
 
     <Fact>
@@ -233,6 +237,15 @@ Public Class MainMenuTests
         ZenteVexTests.Answered(Sub() CalibrationEditorModule.ReleaseEdit(edit, False), "", "")
         Assert.Empty(CalibrationEditorModule.Sessions)
         Assert.False(menu.Available)
+
+        ' A calibration above &H80000000 is undone as well.
+        edit.CalibrationStartAddress = &H80001000UL
+        CalibrationEditorModule.RegisterEdit(edit)
+        ZenteVexTests.EcuMemory(&H80001003L, 1, {9})
+        CalibrationEditorModule.RecordChange(edit, {New EvneZa.ModifiedByteInfo With {.offset = 3, .valueBefore = 7, .valueAfter = 9}})
+        menu.DropDownItems.OfType(Of ToolStripMenuItem).Single().DropDownItems(2).PerformClick()
+        Assert.Equal(7, ZenteVexTests.EcuMemory(&H80001003L, 1)(0))
+        ZenteVexTests.Answered(Sub() CalibrationEditorModule.ReleaseEdit(edit, False), "", "")
     End Sub
 
     ''' <summary>
@@ -368,6 +381,8 @@ Public Class MainMenuTests
                 chart.Show()
                 Application.DoEvents()
                 Assert.Equal(chart.Handle, ProcessAndWindowModule.FindProcessByStringBeginOfMainwindow("ECT Charting Tool"))
+                ' One that doesn't close (busy, or asking the user) doesn't hold the main menu's close.
+                Assert.True(Threading.Tasks.Task.Run(AddressOf WindowStateNotifier.WindowNotifier.CloseAllWindows).Wait(30000))
             End Using
         Finally
             tool.Kill()
