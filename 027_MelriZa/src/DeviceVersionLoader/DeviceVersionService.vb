@@ -86,15 +86,15 @@ Namespace DeviceVersionLoader
                 ' Of the rows with CalibrationType=1, the one with the lowest Counter supplies
                 ' both addresses.
                 Dim calibrationRows() As DataRow = memoryMapData.Tables("MemoryMap").Select("CalibrationType=1", "Counter ASC")
-                If calibrationRows(0)("XA_DefaultStatusAddress").ToString <> "" Then
-                    App.DeviceStatus.CalibrationTools.CalibrationObjectGuid = calibrationRows(0)("XA_DefaultStatusAddress").ToString
+                If CalneZa.StringModule.StringaNonNull(calibrationRows(0), "XA_DefaultStatusAddress") <> "" Then
+                    App.DeviceStatus.CalibrationTools.CalibrationObjectGuid = CalneZa.StringModule.StringaNonNull(calibrationRows(0), "XA_DefaultStatusAddress")
                 Else
                     App.DeviceStatus.CalibrationTools.CalibrationObjectGuid = ""
                 End If
                 ' An empty XA_EnableAddress leaves CalibrationSourceDevice empty, which
                 ' ReadStaticTableAddress reports as an error.
-                If calibrationRows(0)("XA_EnableAddress").ToString <> "" Then
-                    App.DeviceStatus.CalibrationTools.CalibrationSourceDevice = calibrationRows(0)("XA_EnableAddress").ToString
+                If CalneZa.StringModule.StringaNonNull(calibrationRows(0), "XA_EnableAddress") <> "" Then
+                    App.DeviceStatus.CalibrationTools.CalibrationSourceDevice = CalneZa.StringModule.StringaNonNull(calibrationRows(0), "XA_EnableAddress")
                 Else
                     App.DeviceStatus.CalibrationTools.CalibrationSourceDevice = ""
                 End If
