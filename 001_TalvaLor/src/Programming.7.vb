@@ -265,8 +265,8 @@ Partial Public Class Programming
             If _pseudoProgrammerProcess IsNot Nothing Then
                 Try
                     ' A running process gets the message posted to its main window and up to 1000
-                    ' ms to exit while messages are pumped. It is then killed if still running. Exceptions are
-                    ' swallowed, so the forms below are still handled.
+                    ' ms to exit while messages are pumped. It is then killed if still running.
+                    ' Exceptions are swallowed, so the forms below are still handled.
                     If Not _pseudoProgrammerProcess.HasExited() Then
 
                         PostMessageA(_pseudoProgrammerProcess.MainWindowHandle, ERRORE_Errore_di_timeout_durante_la_attesa_del_Frame_di_dati, 0, 0)

@@ -509,8 +509,8 @@ Partial Public Class EvmeLor
             ' aggiorna la lista dispositivi se c'è stato un cambiamento nei bit di criptazione (potrebbe avvenire quando si carica un file criptato che un precedente utente ha erroneamente salvato come non criptato, o viceversa)
             aa = System.Environment.TickCount
             ' The flags can come from the cache, the server or the local file. After a successful
-            ' load, any difference from the device list rewrites that row and saves the list. Both flags were set
-            ' to False above, so only the load path can make them True.
+            ' load, any difference from the device list rewrites that row and saves the list. Both
+            ' flags were set to False above, so only the load path can make them True.
             If localmyreadxml_device_success AndAlso (DeviceIsEncryptedFlag <> DeviceIsEncrypted Or DeviceIsPPFlag <> DICP) Then
                 Dim ContatoreDevice As Integer
                 ContatoreDevice = GetDevice_Index(XMLFileName)

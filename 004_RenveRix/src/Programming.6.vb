@@ -488,9 +488,9 @@ ErroreChiudiFileEesci:
         End If
 
         ' The header is accepted in two cases. One is when no header offset and no map file are
-        ' configured; the ByRef addresses are then left as the caller passed them. The other is when every range
-        ' read has stop above start and a span under 1048576 (1 MiB). Start 0 with stop 1048575
-        ' still passes.
+        ' configured; the ByRef addresses are then left as the caller passed them. The other is
+        ' when every range read has stop above start and a span under 1048576 (1 MiB). Start 0
+        ' with stop 1048575 still passes.
         If (Indirizzo_interno_a_file <= 0 And Trim(NomeFileTab) = "") Or (Indirizzo_interno_a_file > 0 And Trim(NomeFileTab) <> "" And AdrStopBin > AdrStartBin And AdrStopBin - AdrStartBin < 1024 * 1024 And AdrStopTab > AdrStartTab And AdrStopTab - AdrStartTab < 1024 * 1024) Or (Trim(NomeFileTab) = "" And AdrStopBin > AdrStartBin And AdrStopBin - AdrStartBin < 1024 * 1024) Then
             ' 2) Test del file programma.tab da scrivere
             '    Dovrebbe essere possibile leggere il file per intero,

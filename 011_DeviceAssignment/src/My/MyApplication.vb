@@ -49,7 +49,8 @@ Namespace My
 
             MainMenuStartup.AboutDialog = New AboutBox(Info)
 
-            ' Runs when the stored version differs from this one, carrying over settings saved by the previous version.
+            ' Runs when the stored version differs from this one, carrying over settings saved by
+            ' the previous version.
             If localVersion <> Info.Version.ToString Then
                 My.Settings.Upgrade()
             End If

@@ -279,8 +279,8 @@ namespace bravelia.ASAP2
 
         /// <summary>
         /// Copy constructor used by reflection for each child. The child list is rebuilt at every
-        /// level, so the copy shares no nodes with the original. Start and end lines are not copied and stay -1, so findNode(int)
-        /// never finds a copy.
+        /// level, so the copy shares no nodes with the original. Start and end lines are not
+        /// copied and stay -1, so findNode(int) never finds a copy.
         /// </summary>
         protected internal A2LNODE(A2LNODE node, A2LNODE parent)
         {
