@@ -219,9 +219,8 @@ Public Class DalmeTraTests
         ZenteVexTests.EcuMemory(&H4000 + 133 * 6, 6, {0, 0, 0, 0, 0, 0})
         ZenteVexTests.EcuMemory(&H1000, 16, Enumerable.Range(21, 16).Select(Function(b) CByte(b)).ToArray())
         ' The main menu: running (a program of its name), its message window, texts, line and device list.
-        File.Copy("/usr/lib/mono/4.5/csharp.exe", "ECTMainMenu.exe", True)
-        Dim mainMenu As Process = Process.Start(New ProcessStartInfo("mono", "ECTMainMenu.exe") With {.UseShellExecute = False, .RedirectStandardInput = True})
-        Dim receiver As New ECTMainMenu.ClsWindowMessaging
+        Dim mainMenu As Process = MainMenuTests.StartMainMenu(".")
+        Dim receiver As ECTMainMenu.ClsWindowMessaging = MainMenuTests.messaging
         CalibrationEditing.CalibrationEditorModule.Sessions.Clear()
         Resources2.LanguageHelper.MainMenuData = New DataSet
         Resources2.LanguageHelper.CommonMenuData = New DataSet
@@ -288,7 +287,6 @@ Public Class DalmeTraTests
             AppState.CalibrationGlobals.Calibrations(2).FormLoaded = False
             AppState.CalibrationGlobals.Calibrations(2).ECTCommObj.SCO_ChiudiServerComunicazione()
             CalibrationEditing.CalibrationEditorModule.Sessions.Clear()
-            receiver.Dispose()
             mainMenu.Kill()
         End Try
     End Sub
