@@ -15,6 +15,7 @@ Module ChannelTableHelper
         Dim i As Integer
 
         DeviceControl.DeviceCommands.StartCommunication()
+        Try
 
         ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.DevIDVAR(ProjectSession.AppDataContainer.sR2LgCdHgi).StaticTableStartAddress.Initialize()
 
@@ -91,8 +92,10 @@ Module ChannelTableHelper
                 ChangeTracker.CalibrationSession.yClWGi7pyA()
             End If
 
-            DeviceControl.DeviceCommands.StopCommunication()
         End If
+        Finally
+            DeviceControl.DeviceCommands.StopCommunication()
+        End Try
     End Sub
 
     ''' <summary>
@@ -119,10 +122,11 @@ Module ChannelTableHelper
                 GotSize = StandardAddressObj.VarAddressAndSize.VarSource.VariableDesignedSize(ApplicationHost.CalibrationSession.wAbCqZHbIx)
             End If
 
-            DeviceControl.DeviceCommands.StopCommunication()
-
-            GetChannelDesignedSize = GotSize
         End If
+
+        DeviceControl.DeviceCommands.StopCommunication()
+
+        GetChannelDesignedSize = GotSize
     End Function
 
     ''' <summary>
@@ -153,7 +157,14 @@ Module ChannelTableHelper
             StandardAddressObj.DtbELFVarType = 1
         End If
         StandardAddressObj.VarAddressAndSize.VarSource.Type = CalneZa.ECTConst.AddressType.StaticTableAddress
-        ' CInt throws InvalidCastException on empty or non-numeric text in CanDatiStIndex.
+        ' Empty or non-numeric text in CanDatiStIndex cannot be converted, so nothing is read.
+        If Not IsNumeric(ApplicationHost.CalibrationSession.rduQClBtri().CanDatiStIndex.Text) Then
+            ApplicationHost.CalibrationSession.rduQClBtri().Indirizzo.Text = "#"
+            ApplicationHost.CalibrationSession.rduQClBtri().CanDatiDato.Text = "#"
+            ApplicationHost.CalibrationSession.rduQClBtri().CanDatiNByteECU.Text = "#"
+            DeviceControl.DeviceCommands.StopCommunication()
+            Exit Sub
+        End If
         StandardAddressObj.VarAddressAndSize.VarSource.StaticTableIndex = CInt(ApplicationHost.CalibrationSession.rduQClBtri().CanDatiStIndex.Text)
 
         If ApplicationHost.CalibrationSession.SeRCCv0mNg(0).ECTCommObj.DevIDVAR(ProjectSession.AppDataContainer.sR2LgCdHgi).ElfOriented Then
@@ -389,7 +400,7 @@ Module ChannelTableHelper
                 ChangeTracker.CalibrationSession.GLwZkGoD5K = True
                 ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels add field Oscilloscope"
             Else
-                If CBool(ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns("Oscilloscope").DefaultValue) Then
+                If IsDBNull(ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns("Oscilloscope").DefaultValue) OrElse CBool(ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns("Oscilloscope").DefaultValue) Then
                     ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns("Oscilloscope").DefaultValue = False
                     UpgradeDone = True
                     ChangeTracker.CalibrationSession.GLwZkGoD5K = True
@@ -416,7 +427,7 @@ Module ChannelTableHelper
                 ChangeTracker.CalibrationSession.GLwZkGoD5K = True
                 ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels add field Exportable"
             Else
-                If Not CBool(ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns("Exportable").DefaultValue) Then
+                If IsDBNull(ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns("Exportable").DefaultValue) OrElse Not CBool(ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns("Exportable").DefaultValue) Then
                     ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns("Exportable").DefaultValue = True
                     UpgradeDone = True
                     ChangeTracker.CalibrationSession.GLwZkGoD5K = True
@@ -578,7 +589,7 @@ Module ChannelTableHelper
                 ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels add field UseMaxSize"
                 For Each CurRow As DataRow In ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Rows
                     If CBool(CurRow("IsArray")) Then
-                        Select Case (CInt(CInt(CurRow("Type")) / 256) And 255) * 256
+                        Select Case ((CInt(CurRow("Type")) \ 256) And 255) * 256
                             Case 1024
                                 CurRow("UseMaxSize") = True
                             Case Else
@@ -692,10 +703,14 @@ Module ChannelTableHelper
         ElseIf Table.TableName = "Channels" Then
             NextTabAdr = 0
             If Table.Rows.Count > 0 Then
-                ' The next TabAdr is the last row's TabAdr plus 1, not the highest one in the
-                ' table. A last row with 7 gives 8, and an unnamed channel is then called "-- 8".
+                ' The next TabAdr is the highest TabAdr in the table plus 1, null values skipped.
+                ' A highest value of 7 gives 8, and an unnamed channel is then called "-- 8".
                 ' An empty table starts at 0.
-                If Table.Columns.Contains("TabAdr") Then NextTabAdr = CInt(Table.Rows(LastIndex)("TabAdr")) + 1
+                If Table.Columns.Contains("TabAdr") Then
+                    For Each TabRow As DataRow In Table.Rows
+                        If TabRow.RowState <> DataRowState.Deleted AndAlso Not IsDBNull(TabRow("TabAdr")) AndAlso CInt(TabRow("TabAdr")) + 1 > NextTabAdr Then NextTabAdr = CInt(TabRow("TabAdr")) + 1
+                    Next
+                End If
             End If
             If Name = "" Then
                 NewRow("FactoryName") = "-- " & Trim(Str(NextTabAdr))
@@ -815,9 +830,8 @@ Module ChannelTableHelper
             Dim MsgParams() As String = {""}
             Dim RowText As String = ""
             Dim GridIndex As Integer = RowIndex
-            ' The prompt row comes from the grid, while RemoveAt below uses the same index on the
-            ' table. The two refer to the same channel only while the grid order matches the table
-            ' order.
+            ' The prompt row comes from the grid, and the same row is removed below, whatever the
+            ' grid order.
             Dim CurRow As DataRow = CType(ApplicationHost.CalibrationSession.rduQClBtri().CHANNELS_ALL.Rows(GridIndex).DataBoundItem, DataRowView).Row
             If CurRow.Table.Columns.Contains("Tabadr") Then RowText = RowText & vbCrLf & "[" & CStr(CurRow("TabAdr")) & "] "
             RowText &= CStr(CurRow("FactoryName"))
@@ -825,9 +839,9 @@ Module ChannelTableHelper
             MsgParams = New String(0) {}
             MsgParams(0) = "1"
             If abyiUSQMbqu39lb9tj.IdGenerator.tL68pbkutR(MessageCaptions.ExportMessages.mfGLOlB3o5, MessageCaptions.ExportMessages.p1lLpD5nbr, Constants.ExportOptions.lB34hilJn2, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, 3, MsgParams) = MsgBoxResult.Yes Then
-                ' RemoveAt takes the row out of the collection instead of marking it Deleted, so
+                ' Remove takes the row out of the collection instead of marking it Deleted, so
                 ' no deleted row is left for RejectChanges or for a later AcceptChanges.
-                ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Rows.RemoveAt(RowIndex)
+                ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Rows.Remove(CurRow)
             End If
         End If
     End Sub
@@ -883,7 +897,7 @@ Module ChannelTableHelper
             End If
         End If
 
-        Applies = False
+        MustSet = False
         Prefix = "BreakPoint1_"
         Applies = False
         ' A breakpoint takes the default only when it has no FactoryName of its own and Type is
@@ -921,6 +935,7 @@ Module ChannelTableHelper
             End If
         End If
 
+        MustSet = False
         Prefix = "BreakPoint2_"
         Applies = False
         If CurRow.Table.Columns.Contains(Prefix & "Format") Then
@@ -971,7 +986,7 @@ Module ChannelTableHelper
                     Else
                         ElfType = 0
                     End If
-                    Dim ConvType As Integer = (CInt(CInt(CurRow("Type")) / 256) And 255) * 256
+                    Dim ConvType As Integer = ((CInt(CurRow("Type")) \ 256) And 255) * 256
                     Select Case ConvType
                         ' For the text and hex conversion types the format is fixed. It is
                         ' overwritten whenever it differs, even without ForceDefault.
@@ -1078,7 +1093,7 @@ Module ChannelTableHelper
                     End If
                 End If
 
-                Dim ConvType As Integer = CInt(CInt(CurRow("Type")) / 256) And 255
+                Dim ConvType As Integer = (CInt(CurRow("Type")) \ 256) And 255
                 Dim ScalingParam1 As Double
                 Dim ScalingParam2 As Double
                 Dim ScalingParam3 As Double
@@ -1104,7 +1119,7 @@ Module ChannelTableHelper
                 ' Conversion types 512, 768, 1024 and 1280 are formatted by ReadChannelValue
                 ' straight from the raw bytes, without the G1/O1/G2/O2 scaling. So no numeric
                 ' range is computed for them, and Min and Max are written as 0.
-                Select Case (CInt(CInt(CurRow("Type")) / 256) And 255) * 256
+                Select Case ((CInt(CurRow("Type")) \ 256) And 255) * 256
                     Case 512, 768, 1024, 1280
                     Case Else
                         If CurRow.Table.Columns.Contains("ELFVarType") Then
@@ -1307,7 +1322,7 @@ Module ChannelTableHelper
     ''' dFRZmBkCaH as UpgradeChannelsSchema does.
     ''' </summary>
     Public Sub ValidateChannelRow(ByVal ElfOriented As Boolean, ByRef CurRow As DataRow, ByRef Changed As Boolean)
-        ' These two null fixes come first because the CInt calls just below throw on DBNull. A
+        ' These null fixes come first because the CInt calls below throw on DBNull. A
         ' null NByteSingleValue is set to 0 here. In non-ELF projects it is then replaced by a
         ' size derived from NByte.
         If IsDBNull(CurRow("NByteSingleValue")) Then
@@ -1322,13 +1337,25 @@ Module ChannelTableHelper
             ChangeTracker.CalibrationSession.G0EZNNtIdO = True
             ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & "  Type null"
         End If
+        If IsDBNull(CurRow("NByte")) Then
+            CurRow("NByte") = 0
+            Changed = True
+            ChangeTracker.CalibrationSession.G0EZNNtIdO = True
+            ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " NByte null"
+        End If
+        If IsDBNull(CurRow("LoggerNBytes")) Then
+            CurRow("LoggerNBytes") = 0
+            Changed = True
+            ChangeTracker.CalibrationSession.G0EZNNtIdO = True
+            ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " LoggerNBytes null"
+        End If
 
         Dim TypeValue As Integer = CInt(CurRow("Type"))
         Dim LowByte As Integer = TypeValue And 255
         ' Type packs a low byte and a conversion type byte at bits 8 to 15. Only conversion types
         ' 0 to 5 are accepted. Any other value is cleared and the low byte is kept. Example: Type
         ' 1793 has conversion type 7 and becomes 1.
-        Dim ConvType As Integer = CInt(TypeValue / 256) And 255
+        Dim ConvType As Integer = (TypeValue \ 256) And 255
         If ConvType < 0 Or ConvType > 5 Then
             ConvType = 0
             TypeValue = LowByte
@@ -1390,10 +1417,11 @@ Module ChannelTableHelper
 
         FixLoggerByteCount(CurRow, Changed)
 
-        ' The column is added to the Channels table during the first row's validation, so only
-        ' that row skips the null check. Every later row takes the Else branch.
+        ' The column is added to the Channels table during the first row's validation, and that
+        ' row is set to 0 right away. Every later row takes the Else branch.
         If Not ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Contains("CorrectionType") Then
             ProjectSession.AppDataContainer.ISDLBDARvQ.Tables("Channels").Columns.Add(CalneZa.CommonModuleAC.AggiungiCampo("CorrectionType", 4, Nothing))
+            CurRow("CorrectionType") = 0
             Changed = True
             ChangeTracker.CalibrationSession.GLwZkGoD5K = True
             ChangeTracker.CalibrationSession.dFRZmBkCaH &= vbCrLf & "Channels add field CorrectionType"
@@ -1461,11 +1489,13 @@ Module ChannelTableHelper
         If NoAddress Then
             If CalneZa.StringModule.Int32NonNull(CurRow, "NByteSingleValue") <> 0 Then
                 CurRow("NByteSingleValue") = 0
+                Changed = True
                 ChangeTracker.CalibrationSession.G0EZNNtIdO = True
                 ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " NByteSingleValue reset"
             End If
             If CalneZa.StringModule.Int32NonNull(CurRow, "NByte") <> 0 Then
                 CurRow("NByte") = 0
+                Changed = True
                 ChangeTracker.CalibrationSession.G0EZNNtIdO = True
                 ChangeTracker.CalibrationSession.CqiZvuPk31 &= vbCrLf & CurRow.Table.TableName & " NByte reset"
             End If
@@ -1511,7 +1541,7 @@ Module ChannelTableHelper
 
         ' UseMaxSize is kept only for the text and hex conversion types 512, 768, 1024 and 1280.
         ' Numeric channels always have it cleared.
-        Select Case (CInt(CInt(CurRow("Type")) / 256) And 255) * 256
+        Select Case ((CInt(CurRow("Type")) \ 256) And 255) * 256
             Case 512, 768, 1024, 1280
             Case Else
                 If CurRow.Table.Columns.Contains("UseMaxSize") Then
@@ -1581,8 +1611,8 @@ Module ChannelTableHelper
     End Sub
 
     ''' <summary>
-    ''' Returns True when the leftmost index of a name such as "x[0][2]" is 0. Each pass drops three
-    ''' characters, which is one single-digit index like "[2]". The last pass, on the leftmost
+    ''' Returns True when the leftmost index of a name such as "x[0][2]" is 0. Each pass drops the
+    ''' last index, such as "[2]" or "[12]". The last pass, on the leftmost
     ''' index, decides. Examples: "x[0][2]" gives True, "x[2][0]" gives False, and a name without
     ''' "]" gives False.
     ''' </summary>
@@ -1590,7 +1620,7 @@ Module ChannelTableHelper
         Dim IsFirst As Boolean = False
         Do While VarName.EndsWith("]")
             IsFirst = VarName.EndsWith("[0]")
-            VarName = VarName.Substring(0, VarName.Length - 3)
+            VarName = VarName.Substring(0, Math.Max(0, VarName.LastIndexOf("[")))
         Loop
         IsFirstArrayElement = IsFirst
     End Function
