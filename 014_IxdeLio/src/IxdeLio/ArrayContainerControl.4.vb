@@ -51,6 +51,7 @@ Partial Public Class ArrayContainerControl
                                 ' so a lock held by an outer caller is restored instead of being
                                 ' forced off.
                                 PreviousLock = EditorGeneral.ImpostaBlocco(True)
+                                Try
 
                                 ' When Navigator_text is disabled, the fields and the side bar are
                                 ' left as they were. The range check, the lock restore and the
@@ -397,9 +398,12 @@ Partial Public Class ArrayContainerControl
                                 End If
 
 
-                                ' The lock is restored before the non-ELF address and size check,
-                                ' so that check runs with the caller's lock state.
-                                EditorGeneral.ImpostaBlocco(PreviousLock)
+                                Finally
+                                    EditorGeneral.StopCambiaRecord = False
+                                    ' The lock is restored before the non-ELF address and size check,
+                                    ' so that check runs with the caller's lock state.
+                                    EditorGeneral.ImpostaBlocco(PreviousLock)
+                                End Try
                                 VerificaIndirizzoESizePerDatabaseNonELF_array(CType(MyNavigator.BindingSource.Current, DataRowView).Row)
                             End If
                         End If
