@@ -49,7 +49,7 @@ Partial Public Class ArrayContainerControl
                         CType(MyNavigator.BindingSource.Current, DataRowView).Row("NByteSingleValue") = 0
                     End If
                 Else
-                    ArrayBar.ChangeItem(12, , "3",,,,,)
+                    ArrayBar.ChangeItem(12, , "2",,,,,)
                     If CInt(CType(MyNavigator.BindingSource.Current, DataRowView).Row("NByteSingleValue")) <> 2 Then
                         CType(MyNavigator.BindingSource.Current, DataRowView).Row("NByteSingleValue") = 2
                     End If
