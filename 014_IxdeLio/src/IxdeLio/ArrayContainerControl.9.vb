@@ -248,10 +248,10 @@ End Class
             End If
             Try
                 Dim Deffilecontent() As String = IO.File.ReadAllLines(ecuproject_deffilepath)
-                ' Empty lines are dropped and the rest are joined with no separator. Tabs become
+                ' Empty lines are dropped and the rest are joined with a space. Tabs become
                 ' spaces so that SplitEsa only has to split on single spaces.
                 Dim preset As List(Of String) = (From p As String In Deffilecontent Where Not String.IsNullOrEmpty(p)).ToList
-                Dim realcontent As String = String.Join("", preset)
+                Dim realcontent As String = String.Join(" ", preset)
                 realcontent = realcontent.Trim
                 realcontent = realcontent.Replace(vbTab, " ")
                 Dim words() As String = SplitEsa(realcontent, " ", """", True)
@@ -406,9 +406,9 @@ End Class
                 Dim row As DataRow = res.NewRow
                 row("Name") = m.Name
                 row("LongIdentifier") = m.LongIdentifier
-                row("PrgType") = PrgTypes(m.PrgType)
-                row("MemoryType") = MemoryTypes(m.MemoryType)
-                row("Attribute") = Attributes(m.Attribute)
+                row("PrgType") = If(m.PrgType >= 0, PrgTypes(m.PrgType), "")
+                row("MemoryType") = If(m.MemoryType >= 0, MemoryTypes(m.MemoryType), "")
+                row("Attribute") = If(m.Attribute >= 0, Attributes(m.Attribute), "")
                 row("StartAddress") = "0x" + StringModule.HEX_From_Dec(m.StartAddress)
                 row("Size") = "0x" + StringModule.HEX_From_Dec(m.Size)
                 res.Rows.Add(row)
