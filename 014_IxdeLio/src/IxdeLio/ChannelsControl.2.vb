@@ -468,7 +468,7 @@ Partial Public Class ChannelsControl
 
         ' When the current row is hidden, the first matching row is selected. If nothing matches,
         ' the property bar and the groups box are hidden.
-        If (CHANNELS_ALL.Rows(IndiceRecordCanaleCorrenteBase0).Visible = False) Then
+        If IndiceRecordCanaleCorrenteBase0 < 0 OrElse (CHANNELS_ALL.Rows(IndiceRecordCanaleCorrenteBase0).Visible = False) Then
 
             If index > -1 Then
                 VisualizzaCanale(index, False)
