@@ -221,19 +221,19 @@ Partial Public Class ChannelsControl
                     For Each sourceColumn As DataColumn In DeviceModule.DeviceDataSet.Tables(tableName).Columns
                         'inizializzo la cella
                         If sourceColumn.DataType.Name.Equals("String") Then
-                            If (sourceColumn.DefaultValue IsNot Nothing) Then
+                            If (sourceColumn.DefaultValue IsNot Nothing) AndAlso Not IsDBNull(sourceColumn.DefaultValue) Then
                                 currentRow.Item(sourceColumn.ColumnName) = sourceColumn.DefaultValue
                             Else
                                 currentRow.Item(sourceColumn.ColumnName) = ""
                             End If
                         ElseIf sourceColumn.DataType.Name.Equals("Boolean") Then
-                            If (sourceColumn.DefaultValue IsNot Nothing) Then
+                            If (sourceColumn.DefaultValue IsNot Nothing) AndAlso Not IsDBNull(sourceColumn.DefaultValue) Then
                                 currentRow.Item(sourceColumn.ColumnName) = sourceColumn.DefaultValue
                             Else
                                 currentRow.Item(sourceColumn.ColumnName) = False
                             End If
                         Else
-                            If (sourceColumn.DefaultValue IsNot Nothing) Then
+                            If (sourceColumn.DefaultValue IsNot Nothing) AndAlso Not IsDBNull(sourceColumn.DefaultValue) Then
                                 currentRow.Item(sourceColumn.ColumnName) = sourceColumn.DefaultValue
                             Else
                                 currentRow.Item(sourceColumn.ColumnName) = 0
@@ -253,9 +253,8 @@ Partial Public Class ChannelsControl
                             currentRow.Item(targetColumn.ColumnName) = rowOriginale.Item(targetColumn.ColumnName)
 
                             If targetColumn.ColumnName.Contains("_ScalingID") Then   '9.11.2015 gestione cambio arrow
-                                ' The source ID is upper-cased, but the search below compares it
-                                ' case-sensitively, so a current-device ID only matches if it is
-                                ' stored in upper case.
+                                ' The source ID is upper-cased, and the search below compares it
+                                ' ignoring case, so a current-device ID matches in any case.
                                 Dim scalingId As String = CStr(rowOriginale.Item(targetColumn.ColumnName)).ToUpper
 
 
@@ -290,7 +289,7 @@ Partial Public Class ChannelsControl
                                 ' current device's parameters are kept even if they differ, and
                                 ' the difference only goes into the report.
                                 For Each row As DataRow In DeviceModule.DeviceDataSet.Tables("CalibrationScalings").Rows
-                                    If CStr(row.Item("ID")) = scalingId Then
+                                    If String.Equals(CStr(row.Item("ID")), scalingId, StringComparison.OrdinalIgnoreCase) Then
                                         IDCurrent = CStr(row.Item("ID"))
                                         If CDbl(row.Item("G1")) = G1 And CDbl(row.Item("O1")) = O1 And CDbl(row.Item("G2")) = G2 And CDbl(row.Item("O2")) = O2 Then
                                             params_are_equals = True
