@@ -233,6 +233,8 @@ Partial Public Class ChannelsControl
 
         ' With no candidate source left, the dialog is not shown.
         If FormListEridita.My_List.Rows.Count = 0 Then
+            FormListEridita.Dispose()
+            EREDITARIETA_DALLA_GRIGLIA = False
             Exit Sub
         End If
 
@@ -379,6 +381,7 @@ Partial Public Class ChannelsControl
         Dim My_LinksForm As New FrmElencoLink
 
         My_LinksForm.ShowDialog()
+        My_LinksForm.Dispose()
 
         Call PreparaFormLink(True, True)
 
