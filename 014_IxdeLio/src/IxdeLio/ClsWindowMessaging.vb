@@ -72,8 +72,8 @@ Public Class ClsWindowMessaging
         ' Releases the handle only if one was created, so calling Dispose again does nothing.
         If (Not Me.Handle.Equals(IntPtr.Zero)) Then
 
-            ' release the handle
-            ReleaseHandle()
+            ' destroy the window and release the handle
+            DestroyHandle()
         End If
     End Sub
 
