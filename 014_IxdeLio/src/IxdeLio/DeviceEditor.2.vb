@@ -62,6 +62,7 @@ Partial Friend Class frmDeviceEditor
             Else
                 If Filtered_Gestione_MsgBox(SharedVars.CurrentForm, SharedVars.extern_DialogIsActive, SharedVars.ApplicationMenu, SharedVars.CommonMenu, SharedVars.Extern_LinguaSel, MsgBoxStyle.YesNo, 54, Nothing) = MsgBoxResult.Yes Then
                     ac = New BarForm("")
+                    Try
                     ac.Show()
                     ac.Refresh()
                     IsRebuilding = True
@@ -126,7 +127,14 @@ Partial Friend Class frmDeviceEditor
                     ' The device file has moved to the base path, so the device list is refreshed.
                     ' The disassemble branch does not do this.
                     DeviceExplorer.RefreshDeviceList()
-                    ac.Dispose()
+                    Catch
+                        IsRebuilding = False
+                        StartupModule.ApplicationReady = True
+                        SetEventsEnabled(True)
+                        Throw
+                    Finally
+                        ac.Dispose()
+                    End Try
                 End If
 
             End If
