@@ -77,6 +77,7 @@ Partial Public Class ElfClass
 
     Private ReadOnly c34 As Char = Chr(34)
     Public MyElfoLetto As Boolean = False
+    Private MyNomeFileElfLetto As String = ""
     Public MyNomeVarDaIndividuare As String = ""
     Public MyVarDaIndividuare As String = ""
     Public MyAddressOfVarDaIndividuare As Long = 0
@@ -772,9 +773,9 @@ Partial Public Class ElfClass
             Return False
         End If
 
-        ' Cache hit: the same name was already found with non-empty content. The stored values are
-        ' returned, and neither the file nor the lists are reloaded.
-        If MyElfoLetto And MyVarDaIndividuare <> "" And MyNomeVarDaIndividuare = NomeVarDaIndividuare Then
+        ' Cache hit: the same name was already found with non-empty content in the same file. The
+        ' stored values are returned, and neither the file nor the lists are reloaded.
+        If MyElfoLetto And MyVarDaIndividuare <> "" And MyNomeVarDaIndividuare = NomeVarDaIndividuare And MyNomeFileElfLetto = NomeFileCompleto Then
             VarDaIndividuare = MyVarDaIndividuare
             AddressOfVarDaIndividuare = MyAddressOfVarDaIndividuare
             Return True
@@ -790,12 +791,14 @@ Partial Public Class ElfClass
         Dim TimeElapsed As Long = My.Computer.Clock.TickCount
 
         Dim p_IDsymbolAddress As Long = TimeElapsed
+        MyNomeFileElfLetto = ""
         If Not DatiElfAttivo(NomeFileCompleto, ExcludedPrefixesList, useIncludedAddressRangesList, IncludedAddressRangesList, ArrayGroupingFlag, NomeVarDaIndividuare, SizeVarDaIndividuare, VarDaIndividuare, AddressOfVarDaIndividuare) Then
             If ListaVariabiliElfOriginali.Length = 0 Then
                 Return False
             End If
             Return False
         Else
+            MyNomeFileElfLetto = NomeFileCompleto
         End If
 
         TimeElapsed = My.Computer.Clock.TickCount
@@ -824,16 +827,16 @@ Partial Public Class ElfClass
                             Dim offsetsearch As Integer = v.IndexOf("]", offset)
                             If offsetsearch > -1 Then
                                 ' An entry whose brackets are all zeros starts a new compact
-                                ' entry. Any non-zero index counts toward the current one. For
+                                ' entry. Any non-zero index counts toward the current one when it
+                                ' belongs to the same array, otherwise it starts a new one. For
                                 ' example, a[0][0], a[0][1] and a[1][0] give one entry with count
                                 ' 3 and LastName a[1][0].
                                 If v.Substring(offset + 1, offsetsearch - offset - 1) <> New String("0"c, offsetsearch - offset - 1) Then
-                                    flagIsAnArray = False
-                                    ' Relies on the all-zero element of an array coming before its
-                                    ' other elements, since pippo is -1 until the first compact
-                                    ' entry exists.
-                                    ListaVariabiliElfOriginaleCompatta(pippo).ArrayElementsCount += 1
-                                    ListaVariabiliElfOriginaleCompatta(pippo).LastName = ListaVariabiliElfOriginale(pluto).DaDll.Name
+                                    If pippo > -1 AndAlso NomeBaseArray(ListaVariabiliElfOriginaleCompatta(pippo).oggettobase.DaDll.Name) = NomeBaseArray(ListaVariabiliElfOriginale(pluto).DaDll.Name) Then
+                                        flagIsAnArray = False
+                                        ListaVariabiliElfOriginaleCompatta(pippo).ArrayElementsCount += 1
+                                        ListaVariabiliElfOriginaleCompatta(pippo).LastName = ListaVariabiliElfOriginale(pluto).DaDll.Name
+                                    End If
                                     Exit Do
                                 End If
                             Else
@@ -872,6 +875,12 @@ Partial Public Class ElfClass
         Return Elf_ok
     End Function
 
+
+    Private Function NomeBaseArray(ByVal nome As String) As String
+        Dim p As Integer = nome.IndexOf("[")
+        If p > -1 Then Return nome.Substring(0, p)
+        Return nome
+    End Function
 
     ''' <summary>
     ''' Removes every [...] together with its brackets, for example a[2].b[10] becomes a.b. Removal
