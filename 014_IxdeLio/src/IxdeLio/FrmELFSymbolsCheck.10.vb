@@ -144,8 +144,8 @@ Partial Public Class FrmELFSymbolsCheck
 
                 SizeResult.Text = Size.ToString
 
-                ' If SizeLab does not hold a number, this conversion throws. The callers' empty
-                ' Catch then leaves the previous colour in place.
+                ' If SizeLab does not hold a number, this conversion throws. The list, count and
+                ' equispacing handlers' Catch then marks the size in red.
                 If CType(SizeLab.Text, Integer) = Size Then
 
                     SizeResult.BackColor = Color.White
@@ -286,6 +286,7 @@ Partial Public Class FrmELFSymbolsCheck
 
 
                 Catch ex As Exception
+                    SizeResult.BackColor = Color.Red
                 End Try
             End If
 
@@ -316,7 +317,7 @@ Partial Public Class FrmELFSymbolsCheck
                     DimensionsValueChanged()
 
                 Catch ex As Exception
-
+                    SizeResult.BackColor = Color.Red
                 End Try
 
             End If
@@ -344,7 +345,7 @@ Partial Public Class FrmELFSymbolsCheck
                     DimensionsValueChanged()
 
                 Catch ex As Exception
-
+                    SizeResult.BackColor = Color.Red
                 End Try
 
             End If
@@ -384,6 +385,7 @@ Partial Public Class FrmELFSymbolsCheck
 
 
         Catch ex As Exception
+            SizeResult.BackColor = Color.Red
         End Try
 
     End Sub
