@@ -128,7 +128,7 @@ Partial Public Class FrmELFSymbolsCheck
 
     Private Sub EliminaSelezionati_Click(sender As Object, e As EventArgs) Handles EliminaSelezionati.Click
 
-        Dim RigaCorrente As Integer = CurrentTableGrid.CurrentCell.RowIndex
+        Dim RigaCorrente As Integer = If(CurrentTableGrid.CurrentCell Is Nothing, 0, CurrentTableGrid.CurrentCell.RowIndex)
         Dim ErroriPresenti As Integer
 
         If CurrentTableGrid.SelectedRows.Count = 0 Then
