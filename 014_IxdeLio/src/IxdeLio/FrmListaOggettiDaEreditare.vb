@@ -70,10 +70,10 @@ Public Class FrmListaOggettiDaEreditare
         ListaCampiDataGrid.DataSource = FieldBindedSource
 
 
-        ' An empty array is resized to one slot whose value is Nothing. Nothing compares equal to
-        ' "", so the next check fills that slot with the first grid column's name.
+        ' An empty array is resized to one row whose name is Nothing. Nothing compares equal to
+        ' "", so the next check fills that name with the first grid column's name.
         If My_FieldColumnNamesToShow.Length = 0 Then
-            ReDim My_FieldColumnNamesToShow(0, 0)
+            ReDim My_FieldColumnNamesToShow(0, 1)
         End If
 
         If My_FieldColumnNamesToShow(0, 0) = "" Then
@@ -142,7 +142,7 @@ Public Class FrmListaOggettiDaEreditare
         ListaIDVariabiliDataGrid.DataSource = IDVariablebindedsource
 
         If My_ColumnNamesToShowInTheVariableList.Length = 0 Then
-            ReDim My_ColumnNamesToShowInTheVariableList(0, 0)
+            ReDim My_ColumnNamesToShowInTheVariableList(0, 1)
         End If
 
         If My_ColumnNamesToShowInTheVariableList(0, 0) = "" Then
@@ -414,6 +414,7 @@ Public Class FrmListaOggettiDaEreditare
                 Next
             Next
         End If
+        aBindableCurrencyManager.ResumeBinding()
 
     End Sub
 
