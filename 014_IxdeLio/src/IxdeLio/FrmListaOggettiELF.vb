@@ -434,7 +434,7 @@ Public Class FrmListaOggettiELF
             Next
         End If
 
-        My_ElementToFind = ""
+        My_ElementToFind = Nothing
     End Sub
 
 #End Region
@@ -457,7 +457,7 @@ Public Class FrmListaOggettiELF
     ''' <summary>
     ''' Binds the grid to the table's DefaultView. The filter restarts from My_Rowfilter on each
     ''' call, so the extra conditions never pile up. With My_Rowfilter "Size &gt; 4" and both flags
-    ''' False the filter becomes "Size &gt; 4 AND (Static = false) AND (StructuredVariables =
+    ''' False the filter becomes "(Size &gt; 4) AND (Static = false) AND (StructuredVariables =
     ''' false)".
     ''' </summary>
     Public Sub rappresentazione()
@@ -473,7 +473,11 @@ Public Class FrmListaOggettiELF
             ' sort in place.
             DV1.Sort = My_ColumnNameToSort
         End If
-        DV1.RowFilter = My_Rowfilter
+        If My_Rowfilter <> "" Then
+            DV1.RowFilter = "(" & My_Rowfilter & ")"
+        Else
+            DV1.RowFilter = My_Rowfilter
+        End If
 
         If My_ShowStaticVariables = False Then
             If Not DV1.RowFilter = "" Then
