@@ -115,6 +115,7 @@ Public Class FrmOptions
     End Sub
     Private Sub FrmOptions_FormClosing(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         MainTimerAsTimersTimer.Stop()
+        RemoveHandler Microsoft.Win32.SystemEvents.PowerModeChanged, AddressOf OnPowerChange
     End Sub
 
 End Class
