@@ -351,10 +351,10 @@ Partial Class FrmScalingEdit
         Me.ScalingFormulaLayout.Controls.Add(Me.Panel7, 0, 4)
         Me.ScalingFormulaLayout.Controls.Add(Me.Panel6, 1, 3)
         Me.ScalingFormulaLayout.Controls.Add(Me.Panel3, 0, 3)
-        Me.ScalingFormulaLayout.Controls.Add(Me.Panel34, 0, 1)
+        Me.ScalingFormulaLayout.Controls.Add(Me.Panel34, 1, 1)
         Me.ScalingFormulaLayout.Controls.Add(Me.Panel32, 0, 1)
-        Me.ScalingFormulaLayout.Controls.Add(Me.Panel30, 0, 1)
-        Me.ScalingFormulaLayout.Controls.Add(Me.Panel28, 0, 1)
+        Me.ScalingFormulaLayout.Controls.Add(Me.Panel30, 1, 2)
+        Me.ScalingFormulaLayout.Controls.Add(Me.Panel28, 0, 2)
         Me.ScalingFormulaLayout.Dock = System.Windows.Forms.DockStyle.Fill
         Me.ScalingFormulaLayout.Location = New System.Drawing.Point(0, 0)
         Me.ScalingFormulaLayout.Margin = New System.Windows.Forms.Padding(0)
