@@ -885,14 +885,14 @@ Public Class FrmScalingEdit
             ByteMax = Math.Pow(256, (ByteNum)) / 2 - 1
         End If
 
-        Dim lg1 As Double
-        Dim lo1 As Double
-        Dim lg2 As Double
-        Dim lo2 As Double
+        Dim lg1 As Double = CDbl(frmS.DatiScalatura.RigaSelezionata("G1"))
+        Dim lo1 As Double = CDbl(frmS.DatiScalatura.RigaSelezionata("O1"))
+        Dim lg2 As Double = CDbl(frmS.DatiScalatura.RigaSelezionata("G2"))
+        Dim lo2 As Double = CDbl(frmS.DatiScalatura.RigaSelezionata("O2"))
 
         ' Val reads "." as the decimal separator whatever the culture, matching how the boxes are
         ' written, and gives 0 for text it cannot read. If both limits read the same, the
-        ' derivation returns early and the four fields are written as 0.
+        ' derivation returns early and the four fields keep the current scaling.
         Ricava_conv_lineare_da_limiti(ByteMin, ByteMax, Val(ScalingPreviewMin.Text), Val(ScalingPreviewMax.Text), lg1, lo1, lg2, lo2)
 
         Dim ERRORS As New List(Of String)
