@@ -63,8 +63,8 @@ Namespace IxdeLio
         ' The root node becomes the single entry of this instance, which acts as its container.
         MyBase.Add(lkey, New IxdeLio.GenericObjectTree())
         Me.Item(lkey).Data = treeData
-        Me.Item(lkey).firstKey = lkey
-        Me.Item(lkey).lastKey = lkey
+        Me.firstKey = lkey
+        Me.lastKey = lkey
     End Sub
 
     Public Overridable Function AddChild(ByVal childData As Object, Optional ByVal mykey As String = "") As String
@@ -75,8 +75,8 @@ Namespace IxdeLio
         If MyBase.ContainsKey(lkey) = False Then
             MyBase.Add(lkey, New IxdeLio.GenericObjectTree(childData, True))
         End If
-        If Me.Item(lkey).firstKey = Nothing Then Me.Item(lkey).firstKey = lkey
-        Me.Item(lkey).lastKey = lkey
+        If Me.firstKey = Nothing Then Me.firstKey = lkey
+        Me.lastKey = lkey
         Return lkey
     End Function
 
@@ -132,13 +132,23 @@ Namespace IxdeLio
 
 #Region "Serialization for Saving to file"
     Protected Sub New(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
-        ' The formatter needs this constructor to rebuild the dictionary entries written by
-        ' GetObjectData.
+        ' The formatter needs this constructor to rebuild the dictionary entries and node fields
+        ' written by GetObjectData.
         MyBase.New((info), (context))
+        For Each entry As System.Runtime.Serialization.SerializationEntry In info
+            Select Case entry.Name
+                Case "GenericObjectTree.Data" : m_data = entry.Value
+                Case "GenericObjectTree.firstKey" : m_firstKey = CStr(entry.Value)
+                Case "GenericObjectTree.lastKey" : m_lastKey = CStr(entry.Value)
+            End Select
+        Next
     End Sub
 
     Public Overrides Sub GetObjectData(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
         MyBase.GetObjectData((info), (context))
+        info.AddValue("GenericObjectTree.Data", m_data)
+        info.AddValue("GenericObjectTree.firstKey", m_firstKey)
+        info.AddValue("GenericObjectTree.lastKey", m_lastKey)
     End Sub
 #End Region
 
