@@ -189,20 +189,22 @@ Public Class IncrementsControl
 
         'Rinomino in tutte le tabelle
         For Each Table1 As DataTable In DeviceDataSet.Tables
-            ' References in other tables are renamed first: any row whose Var_IncrementID equals
-            ' the old name takes the new one. The Increments table itself is skipped here and
-            ' renamed below.
+            ' References in other tables are renamed first: any row whose increment column
+            ' (variable, channel or breakpoint) equals the old name takes the new one. The
+            ' Increments table itself is skipped here and renamed below.
             If Table1.TableName <> "Increments" Then
-                If Table1.Columns.Contains("Var_IncrementID") Then
-                    For Each campo As DataRow In Table1.Rows
-                        If StringaNonNull(campo, "Var_IncrementID") = ID_Nome_OLD Then
-                            campo.BeginEdit()
-                            campo.Item("Var_IncrementID") = ID_Nome_NUOVO
-                            campo.EndEdit()
-                            SetChangedflag(True)
-                        End If
-                    Next
-                End If
+                For Each colonna As String In New String() {"Var_IncrementID", "Channel_IncrementID", "BreakPoint1_IncrementID", "BreakPoint2_IncrementID", "BreakPoint3_IncrementID"}
+                    If Table1.Columns.Contains(colonna) Then
+                        For Each campo As DataRow In Table1.Rows
+                            If StringaNonNull(campo, colonna) = ID_Nome_OLD Then
+                                campo.BeginEdit()
+                                campo.Item(colonna) = ID_Nome_NUOVO
+                                campo.EndEdit()
+                                SetChangedflag(True)
+                            End If
+                        Next
+                    End If
+                Next
             End If
         Next
 
