@@ -335,11 +335,13 @@ Partial Public Class Memory_Control
             End If
 
         Catch ex As Exception
-            ' The error is only logged. Fields loaded before the failure keep their new values and
-            ' the rest keep the previous record's.
+            ' The error is logged and the follow-up checks are skipped. Fields loaded before the
+            ' failure keep their new values and the rest keep the previous record's.
             SuperDebugPrint(ex.Message)
+            SetMemoryInitializing(PreviousMemoryInitializing)
+            Exit Sub
         End Try
-        ' These run even when no record is selected or loading failed.
+        ' These run even when no record is selected.
         VerificaNomeFileEParametri()
         VerificaSeProporreCreazioneAutomaticaS19()
         SetMemoryInitializing(PreviousMemoryInitializing)
