@@ -459,6 +459,7 @@ Partial Public Class Memory_Control
         VerificaAbilitazioneCampiSubordinatiAStartAddress_PermanentWrite()
 
         VerificaCorrettezzaIndirizzo(XA_ResetECUAddress)
+        VerificaCorrettezzaIndirizzo(XA_ShutDownTimeAddressBox)
     End Sub
 
     ''' <summary>
