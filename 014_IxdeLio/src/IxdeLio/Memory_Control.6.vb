@@ -247,15 +247,15 @@ Partial Public Class Memory_Control
             EvidenziaPannelloCorrispondenteATipoTrasmissione()
             VerificheInizialiAIndirizzi()
             VerificaVisibilityButtonsMemoryControl()
-            ' Runs after VerificaVisibilityButtonsMemoryControl. Its Delete setting replaces the
-            ' count-based one, so the Delete button ends up following expert mode alone.
+            ' Runs after VerificaVisibilityButtonsMemoryControl. Its Delete setting combines
+            ' expert mode with the record count, so Delete stays off with no records.
             VerificaAbilitazioniInFunzioneDiExpertMode()
         End If
     End Sub
 
     Sub VerificaAbilitazioniInFunzioneDiExpertMode()
         ' One expert-mode value enables or disables all editing groups and the Add and Delete
-        ' buttons together.
+        ' buttons together. Delete also needs at least one record.
         MMMainGB.Enabled = AbilitazioniInFunzioneDiExpertMode
         MMTransmissionGB.Enabled = AbilitazioniInFunzioneDiExpertMode
         MMAddressGB.Enabled = AbilitazioniInFunzioneDiExpertMode
@@ -265,7 +265,7 @@ Partial Public Class Memory_Control
         ' editing.
         learnGB.Visible = LearnEnable.Checked And AbilitazioniInFunzioneDiExpertMode
         BindingNavigatorAddNewItem.Enabled = AbilitazioniInFunzioneDiExpertMode
-        BindingNavigatorDeleteItem.Enabled = AbilitazioniInFunzioneDiExpertMode
+        BindingNavigatorDeleteItem.Enabled = AbilitazioniInFunzioneDiExpertMode AndAlso MemoryMapNavigator.BindingSource IsNot Nothing AndAlso MemoryMapNavigator.BindingSource.Count > 0
     End Sub
 
     Sub VerificaVisibilityButtonsMemoryControl()
@@ -477,7 +477,7 @@ Partial Public Class Memory_Control
                 End If
             End If
         Catch ex As Exception
-
+            SuperDebugPrint(ex.Message)
         End Try
     End Sub
 
