@@ -65,7 +65,7 @@ Partial Public Class ScalingsControl
                                 Dim TabellaContainer As String = ""
                                 ' Channels take their relative address from ScalingOFFSET, while
                                 ' calibration tables and shared axes take it from IndexDim1.
-                                Dim IndiceDimensione As Integer
+                                Dim IndiceDimensione As Integer = 0
 
                                 Select Case Ris.tableName
                                     Case "Channels"
