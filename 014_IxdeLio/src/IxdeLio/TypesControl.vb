@@ -375,6 +375,7 @@ Public Class TypesControl
                        Messaggio, indirizzoStringaID)
 
             If Caricamento_OK = False Then
+                mFrm.Dispose()
                 Return False
             End If
             AggiornaVariabileName(Mode_String)
@@ -916,8 +917,8 @@ Public Class TypesControl
                 End If
                 ' In VB And binds tighter than Or, so a variable is listed when its first byte or
                 ' its last byte lies inside the range. A variable that starts before the range and
-                ' ends after it is not listed.
-                If inizioVariabile >= val1 And inizioVariabile <= val2 Or fineVariabile >= val1 And fineVariabile <= val2 Then
+                ' ends after it is listed too.
+                If inizioVariabile >= val1 And inizioVariabile <= val2 Or fineVariabile >= val1 And fineVariabile <= val2 Or inizioVariabile < val1 And fineVariabile > val2 Then
                     Dim nome As String = NomeBaseVariabile(DeviceModule.ElfClassObject.ListaVariabiliElfOriginaleCompatta(index).oggettobase.DaDll.Name)
                     If Not referenziate.Contains(nome) Then nonReferenziate.Add(nome)
                 End If
