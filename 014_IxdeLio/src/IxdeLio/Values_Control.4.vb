@@ -51,7 +51,7 @@ Partial Public Class Values_Control
 
                                 ValuesBar.ChangeItem(30, , tmpstr, , , , , , , , "")
 
-                                Select Case CInt(tipoElementoDaDb)
+                                Select Case CInt(Val(tipoElementoDaDb))
 
                                     Case 10
                                         Dim subtype = CType(CType(Values_Navigator.BindingSource.Current, DataRowView).Row.Item("SubType"), CheckSumTypeId)
@@ -152,7 +152,7 @@ Partial Public Class Values_Control
                                         ValuesBar.ChangeGroup(3, , False)
 
                                         ' This is reached only for types other than 10, 50 and 6.
-                                        Select Case CInt(tipoElementoDaDb)
+                                        Select Case CInt(Val(tipoElementoDaDb))
                                             Case 9
                                                 ValuesBar.ChangeItem(5, , "0", , False, True)
 

@@ -205,7 +205,7 @@ Partial Public Class Values_Control
 
     ''' <summary>The navigator's current record's type code, as text.</summary>
     Private Sub LeggiTipo(ByVal navigatore As BindingNavigator, ByRef tipo As String)
-        tipo = CStr(Leggi_Il_TypeCodeNumber(CType(navigatore.BindingSource.Current, DataRowView).Row))
+        tipo = StringaNonNull(CType(navigatore.BindingSource.Current, DataRowView).Row, "Type")
     End Sub
 
     ''' <summary>A type code's name in the values' type list, else the code itself.</summary>
