@@ -263,7 +263,8 @@ Partial Public Class BpControl
                                 ' CaricaAsseCondiviso writes the row only for control types 1 and
                                 ' 2.
                                 orig_item_value = Me.GetBindingSource.Row(PrefissoCalibrations & "FactoryName")
-                                CaricaAsseCondiviso(orig_item_value)
+                                Dim nome_asse_scelto As String = orig_item_value
+                                CaricaAsseCondiviso(nome_asse_scelto)
                                 If orig_item_value <> CStr(Me.GetBindingSource.Row(PrefissoCalibrations & "FactoryName")) Then mot_to_reload_ig_array = True
                             End If
                         End If
@@ -404,7 +405,10 @@ Partial Public Class BpControl
                         ' numeric ID through the monotonicity lists, and an unknown text maps to
                         ' 0.
                         Dim tempint As Integer = Me.GetIDMonotonicyDaDescrizioneMonotonicity(CStr(Item_value))
-                        If tempint <> GetMonotonicy(Me.GetBindingSource.Row) Then mot_to_reload_ig_array = False
+                        If tempint <> GetMonotonicy(Me.GetBindingSource.Row) Then
+                            ChangeItemValueEx(Me.GetBindingSource.Row, Item.Name, tempint.ToString(), True, mytextboxenabled, BackColorNow, False, False)
+                            mot_to_reload_ig_array = True
+                        End If
                     Case Else
                 End Select
 
@@ -442,9 +446,9 @@ Partial Public Class BpControl
             VerificaCorrettezzaFormat()
             EsaminaStatoDelPrefisso()
             ' BPCountChanged is raised only for the Count item, and not when the prefix equals
-            ' "BrakPoint3_".
+            ' "BreakPoint3_".
             If Item.Name = PrefissoCalibrations & "Count" Then
-                If PrefissoCalibrations <> "BrakPoint3_" Then
+                If PrefissoCalibrations <> "BreakPoint3_" Then
                     RaiseEvent BPCountChanged()
                 End If
             End If
@@ -775,11 +779,13 @@ Partial Public Class BpControl
         If PrefissoCalibrations = "Var_" Or Not is_equispaced Then
 
             ' With ELF type 3 or a formula, Min and Max are overwritten with MinEdit and MaxEdit.
-            ' The locals above were read before this copy, so the checks below compare against the
-            ' earlier Min and Max.
+            ' The locals are updated after this copy, so the checks below compare against the new
+            ' Min and Max.
             If myelftype = 3 Or Me.CurrentBPUsesFormula Then
                 rowofcurrent.Item(PrefissoCalibrations + "Min") = rowofcurrent.Item(PrefissoCalibrations + "MinEdit")
                 rowofcurrent.Item(PrefissoCalibrations + "Max") = rowofcurrent.Item(PrefissoCalibrations + "MaxEdit")
+                minimo_current = minimoedit_current
+                massimo_current = massimoedit_current
                 Me.BpBar.ChangeItem(21, Nothing, NUM_to_STRINGA_decimali_significativi(rowofcurrent.Item(PrefissoCalibrations + "Min"), 10, "."), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
                 Me.BpBar.ChangeItem(26, Nothing, NUM_to_STRINGA_decimali_significativi(rowofcurrent.Item(PrefissoCalibrations + "Max"), 10, "."), Nothing, Nothing, Nothing, Nothing, Nothing, Double.NaN, Double.NaN, Nothing)
             End If
