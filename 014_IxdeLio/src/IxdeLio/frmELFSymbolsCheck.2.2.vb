@@ -155,7 +155,7 @@ Partial Public Class frmELFSymbolsCheck
             For i As Integer = 0 To db.Tables("ListaBruta").Rows.Count - 1
                 usedCondition = ""
                 If EditorSession.ProjectContext.VariablesTable.DefaultView.RowFilter <> "" Then
-                    usedCondition = " AND " + EditorSession.ProjectContext.VariablesTable.DefaultView.RowFilter
+                    usedCondition = " AND (" + EditorSession.ProjectContext.VariablesTable.DefaultView.RowFilter + ")"
                 End If
 
 
