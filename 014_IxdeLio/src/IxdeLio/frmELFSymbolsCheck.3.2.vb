@@ -128,9 +128,9 @@ Partial Public Class frmELFSymbolsCheck
 
                             If Not AppContext.ElfData.ListaVariabiliElfOriginaleCompatta(cIndex).LastName Is Nothing Then
                                 tableFromList.LastName = AppContext.ElfData.ListaVariabiliElfOriginaleCompatta(cIndex).LastName
-                                ' Both branches set LastNameAddress to the symbol's own start
-                                ' address; only the name differs.
-                                tableFromList.LastNameAddress = AppContext.ElfData.ListaVariabiliElfOriginaleCompatta(cIndex).oggettobase.DaDll.Address
+                                ' LastNameAddress is the start address of the last element:
+                                ' start plus element size times (element count - 1).
+                                tableFromList.LastNameAddress = AppContext.ElfData.ListaVariabiliElfOriginaleCompatta(cIndex).oggettobase.DaDll.Address + tableFromList.Originale.DaDll.byteSize * (tableFromList.ArrayElementsCount - 1)
                             Else
                                 tableFromList.LastName = tableFromList.NewName
                                 tableFromList.LastNameAddress = tableFromList.NewNameAddress
