@@ -453,7 +453,7 @@ Partial Public Class FrmELFSymbolsCheck
             If blnVariabileTrovata Then
                 Dim rowchecking As Int32
                 For rowchecking = 0 To CurrentTableGrid.Rows.Count - 1
-                    If Not rowchecking = CurrentTableGrid.CurrentRow.Index Then
+                    If CurrentTableGrid.CurrentRow Is Nothing OrElse Not rowchecking = CurrentTableGrid.CurrentRow.Index Then
                         If NewName.Text = CStr(CurrentTableGrid.Rows(rowchecking).Cells("FactoryName").Value) Then
                             NewName.BackColor = Color.Orange
                             Exit For
