@@ -223,12 +223,13 @@ Partial Public Class frmELFSymbolsCheck
                 CorreggiSizeArray()
             End If
         End If
-        ' Any exception in this block is discarded, and the Update command check below still runs.
+        ' An exception in this block clears the name-changed flag and max-size setting, and the
+        ' Update command check below still runs.
         Try
             If MyObjectsNavigator.BindingSource.Current IsNot Nothing Then
                 Dim TheRow As DataRow
                 TheRow = CType(MyObjectsNavigator.BindingSource.Current, DataRowView).Row
-                _isNameChanged = NewName.Text <> CStr(TheRow("FactoryName"))
+                _isNameChanged = NewName.Text <> Convert.ToString(TheRow("FactoryName"))
                 ' Max size applies only when the trimmed name ends with "]".
                 SessionHelpers.ArraySettings.UseMaxSize = NewName.Text.Trim.EndsWith("]")
                 VerificavisibilityUseMaxSize()
@@ -236,6 +237,8 @@ Partial Public Class frmELFSymbolsCheck
                 VerificaAbilitazioneArrayPortionScrollBar()
             End If
         Catch
+            _isNameChanged = False
+            SessionHelpers.ArraySettings.UseMaxSize = False
         End Try
         VerificaAbilitazioneComandoAggiorna()
     End Sub
