@@ -31,6 +31,7 @@ Partial Public Class FrmELFSymbolsCheck
         If Not ToCheck Is Nothing Then
             If ToCheck.Rows.Count > 0 Then
                 For Each CurrentRow As DataRow In ToCheck.Rows
+                    If CurrentRow.RowState <> DataRowState.Modified Then Continue For
                     For i As Integer = 0 To ToCheck.Columns.Count - 1
                         ' 20090126
                         If CurrentRow(i, DataRowVersion.Current).Equals(CurrentRow(i, DataRowVersion.Original)) = False Then
