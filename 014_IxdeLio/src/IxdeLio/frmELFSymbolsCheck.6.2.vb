@@ -141,7 +141,7 @@ Namespace IxdeLio
 
             ' This is the row index of the current cell, not a count. It is saved before deleting
             ' so the cursor can be put back near the same position at the end.
-            selectedRowCount = CurrentTableGrid.CurrentCell.RowIndex
+            selectedRowCount = If(CurrentTableGrid.CurrentCell Is Nothing, 0, CurrentTableGrid.CurrentCell.RowIndex)
             ' With nothing selected only the message is shown. The closing refresh and
             ' repositioning below still run.
             If CurrentTableGrid.SelectedRows.Count = 0 Then
@@ -234,9 +234,9 @@ Namespace IxdeLio
                         AppState.ProjectContext.CurrentTable.AcceptChanges()
                         UserMessages.MessageHelper.WriteDebugLog("eliminazione - acceptchanges finito", False)
                         'rinumera i tabadr dopo la cancellazione
-                        For i3 = 0 To CurrentTableGrid.Rows.Count - 1
-                            If CInt(CurrentTableGrid.Rows(i3).Cells("TabAdr").Value) <> i3 Then
-                                CurrentTableGrid.Rows(i3).Cells("TabAdr").Value = i3
+                        For i3 = 0 To AppState.ProjectContext.CurrentTable.Rows.Count - 1
+                            If CInt(AppState.ProjectContext.CurrentTable.Rows(i3).Item("TabAdr")) <> i3 Then
+                                AppState.ProjectContext.CurrentTable.Rows(i3).Item("TabAdr") = i3
                             End If
                         Next
                         UserMessages.MessageHelper.WriteDebugLog("eliminazione - rinumerazione tabadr terminata", False)
@@ -398,7 +398,7 @@ Namespace IxdeLio
                 .Columns.Clear()
                 col = 0
                 If EditorHelpers.ArraySettings.ShowTabAdrColumn = True Then
-                    ' DeleteSelectedRows renumbers through this grid column by name.
+                    ' DeleteSelectedRows renumbers TabAdr through the table, not this grid column.
                     .Columns.Add("TabAdr", "index")
                     .Columns(.Columns.Count - 1).DataPropertyName = "TabAdr"
                     .Columns(.Columns.Count - 1).ReadOnly = True
