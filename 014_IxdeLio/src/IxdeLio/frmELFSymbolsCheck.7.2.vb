@@ -299,6 +299,7 @@ TROVA:
     ''' Sorting reorders the rows, so flags stored by index must be recomputed.
     ''' </summary>
     Private Sub OnRowColorsRequested(ByVal sender As Object, ByVal e As System.EventArgs) Handles CurrentTableGrid.Sorted
+        ReDim RowSelection(ProjectContext.CurrentTable.Rows.Count - 1)
         AggiornaColoriRighe()
     End Sub
 
