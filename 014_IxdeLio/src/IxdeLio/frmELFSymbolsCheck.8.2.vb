@@ -216,6 +216,7 @@ Partial Public Class frmELFSymbolsCheck
         TYPES_LIST.Enabled = False
         BreakPoint1_Count.Enabled = False   'questi al cambia tipo non hanno modo di cambiare quindi li abilito false temporaneamente per evitare side-effects
         BreakPoint2_Count.Enabled = False   'questi al cambia tipo non hanno modo di cambiare quindi li abilito false temporaneamente per evitare side-effects
+        Try
 
 
         ' Channels have no type, so both the type list and the dimensions layout are hidden. The
@@ -314,9 +315,11 @@ Partial Public Class frmELFSymbolsCheck
             End Try
         End If
 
+        Finally
         BreakPoint1_Count.Enabled = True    'riabilito i controlli
         BreakPoint2_Count.Enabled = True    'riabilito i controlli
         TYPES_LIST.Enabled = True
+        End Try
 
     End Sub
 
