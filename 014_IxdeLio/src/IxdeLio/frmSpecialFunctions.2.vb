@@ -39,7 +39,7 @@ Public Class frmSpecialFunctions
   End Sub
 
   Public Sub RendiInvisibiliControlliInRigaX(ByVal riga As Integer)
-    For Each ctrl As Control In Me.Controls
+    For Each ctrl As Control In mainLayout.Controls
       'get the position of the control in the table'
       Dim pos As TableLayoutPanelCellPosition = mainLayout.GetCellPosition(ctrl)
       If pos.Row = riga Then ctrl.Visible = False
@@ -239,6 +239,7 @@ Public Class frmSpecialFunctions
   End Sub
 
   Public Sub AggiungiTabellaDaXML(ByVal nometabella As String, ByVal nomeXML As String)
+    Dim TabellaAggiunta As Boolean = False
     Try
       Dim ELF_Data As New DataSet
       ELF_Data.ReadXml(nomeXML)
@@ -254,13 +255,17 @@ Public Class frmSpecialFunctions
       ' The copied table is added first, and CopyTables then reads from the source table into the
       ' table now held under that name.
       CalibrationStore.Database.Tables.Add(dt)
+      TabellaAggiunta = True
 
       CopyTables(ELF_Data.Tables(nometabella), CalibrationStore.Database.Tables(nometabella), "")
       ArraySettings.NeedSaveGuid(True)
       ArraySettings.flagELFModificato = True
       ArraySettings.TestoModifiche = ArraySettings.TestoModifiche & vbCrLf & nometabella & " was added"
     Catch ex As Exception
-
+      If TabellaAggiunta AndAlso CalibrationStore.Database.Tables.Contains(nometabella) Then
+        CalibrationStore.Database.Tables.Remove(nometabella)
+      End If
+      MsgBox(nometabella & ": " & ex.Message, MsgBoxStyle.Critical)
     End Try
   End Sub
 
@@ -275,8 +280,10 @@ Public Class frmSpecialFunctions
 					CalibrationStore.Database.Tables("ELFData").Columns.Add(AggiungiCampo("ArrayGroupingFlag", 1, Nothing))
 				End If
 
-				' ELFData must have at least one row here.
-				CalibrationStore.Database.Tables("ELFData").Rows(0)("ArrayGroupingFlag") = True
+				' The flag is written only when ELFData has at least one row.
+				If CalibrationStore.Database.Tables("ELFData").Rows.Count > 0 Then
+					CalibrationStore.Database.Tables("ELFData").Rows(0)("ArrayGroupingFlag") = True
+				End If
 				ArraySettings.NeedSaveGuid(True)
 			End If
 		Else
