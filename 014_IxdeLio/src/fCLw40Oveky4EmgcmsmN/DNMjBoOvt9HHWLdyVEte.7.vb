@@ -44,7 +44,7 @@ Partial Friend Class frmDeviceEditor
                 AskBaseCanId_ECU_App_Int = CInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_App.Text), False))
 
                 DeviceDataSet.Tables("CAN_Id").Rows(0)("Kernel_Extended_CAN_Id_Flag") = IsCanExtendedKerFrame
-                AskBaseCanId_Extended_Int = CanIDEsaEstesoPossibile_Int << 11
+                AskBaseCanId_Extended_Int = AskBaseCanId_ECU_Kernel_Int << 11
 
                 AskBaseCanId_Kernel_Int = CInt(CalneZa.StringModule.ValTollerante_EsaDecSeparatori((CanIDBaseToEcu_Kernel.Text), False)) Or AskBaseCanId_Extended_Int
                 ' Hex gives uppercase digits without leading zeros, so 2016 becomes 0x7E0.
