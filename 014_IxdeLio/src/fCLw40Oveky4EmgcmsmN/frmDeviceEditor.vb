@@ -53,6 +53,7 @@ Partial Friend Class frmDeviceEditor
         ' Scale relative to 96 DPI. At 144 DPI FontScale is 1.5, so the sizes below become 24, 27,
         ' 30 and 39.
         FontScale = g.DpiX / 96
+        g.Dispose()
 
         BASE_24X24 = 16 * FontScale
 
