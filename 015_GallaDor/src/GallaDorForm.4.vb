@@ -195,9 +195,9 @@ Partial Public Class GallaDorForm
                 ' Vado alla colonna successiva nel resto della riga attuale come posizione di partenza della ricerca
                 IndiceFieldCorrenteBase0 = IndiceFieldCorrenteBase0 + 1
                 While IndiceFieldCorrenteBase0 <= MyDataSet.Tables(NomeTabellaSelezionata).Columns.Count - 1
-                    If UCase(CStr(MyDataSet.Tables(NomeTabellaSelezionata).Rows(IndiceRecordCorrenteBase0).Item(IndiceFieldCorrenteBase0))) Like StringToSearch Then
-                        Riga = CShort(IndiceRecordCorrenteBase0)
-                        Colonna = CShort(IndiceFieldCorrenteBase0)
+                    If Not IsDBNull(MyDataSet.Tables(NomeTabellaSelezionata).Rows(IndiceRecordCorrenteBase0).Item(IndiceFieldCorrenteBase0)) AndAlso UCase(CStr(MyDataSet.Tables(NomeTabellaSelezionata).Rows(IndiceRecordCorrenteBase0).Item(IndiceFieldCorrenteBase0))) Like StringToSearch Then
+                        Riga = CInt(IndiceRecordCorrenteBase0)
+                        Colonna = CInt(IndiceFieldCorrenteBase0)
                         GoTo esci
 
                     Else
@@ -213,9 +213,9 @@ Partial Public Class GallaDorForm
                 While IndiceRecordCorrenteBase0 <= MyDataSet.Tables(NomeTabellaSelezionata).Rows.Count - 1
                     IndiceFieldCorrenteBase0 = 0
                     While IndiceFieldCorrenteBase0 <= MyDataSet.Tables(NomeTabellaSelezionata).Columns.Count - 1
-                        If UCase(CStr(MyDataSet.Tables(NomeTabellaSelezionata).Rows(IndiceRecordCorrenteBase0).Item(IndiceFieldCorrenteBase0))) Like StringToSearch Then
-                            Riga = CShort(IndiceRecordCorrenteBase0)
-                            Colonna = CShort(IndiceFieldCorrenteBase0)
+                        If Not IsDBNull(MyDataSet.Tables(NomeTabellaSelezionata).Rows(IndiceRecordCorrenteBase0).Item(IndiceFieldCorrenteBase0)) AndAlso UCase(CStr(MyDataSet.Tables(NomeTabellaSelezionata).Rows(IndiceRecordCorrenteBase0).Item(IndiceFieldCorrenteBase0))) Like StringToSearch Then
+                            Riga = CInt(IndiceRecordCorrenteBase0)
+                            Colonna = CInt(IndiceFieldCorrenteBase0)
                             GoTo esci
                         Else
                             IndiceFieldCorrenteBase0 = IndiceFieldCorrenteBase0 + 1
@@ -231,9 +231,9 @@ Partial Public Class GallaDorForm
                     IndiceFieldCorrenteBase0 = 0
 
                     While IndiceFieldCorrenteBase0 <= MyDataSet.Tables(NomeTabellaSelezionata).Columns.Count - 1
-                        If UCase(CStr(MyDataSet.Tables(NomeTabellaSelezionata).Rows(IndiceRecordCorrenteBase0).Item(IndiceFieldCorrenteBase0))) Like StringToSearch Then
-                            Riga = CShort(IndiceRecordCorrenteBase0)
-                            Colonna = CShort(IndiceFieldCorrenteBase0)
+                        If Not IsDBNull(MyDataSet.Tables(NomeTabellaSelezionata).Rows(IndiceRecordCorrenteBase0).Item(IndiceFieldCorrenteBase0)) AndAlso UCase(CStr(MyDataSet.Tables(NomeTabellaSelezionata).Rows(IndiceRecordCorrenteBase0).Item(IndiceFieldCorrenteBase0))) Like StringToSearch Then
+                            Riga = CInt(IndiceRecordCorrenteBase0)
+                            Colonna = CInt(IndiceFieldCorrenteBase0)
                             GoTo esci
                         Else
                             IndiceFieldCorrenteBase0 = IndiceFieldCorrenteBase0 + 1
@@ -247,9 +247,9 @@ Partial Public Class GallaDorForm
                 IndiceRecordCorrenteBase0 = TempIndex
                 IndiceFieldCorrenteBase0 = 0
                 While IndiceFieldCorrenteBase0 <= SaveColonna - 1
-                    If UCase(CStr(MyDataSet.Tables(NomeTabellaSelezionata).Rows(IndiceRecordCorrenteBase0).Item(IndiceFieldCorrenteBase0))) Like StringToSearch Then
-                        Riga = CShort(IndiceRecordCorrenteBase0)
-                        Colonna = CShort(IndiceFieldCorrenteBase0)
+                    If Not IsDBNull(MyDataSet.Tables(NomeTabellaSelezionata).Rows(IndiceRecordCorrenteBase0).Item(IndiceFieldCorrenteBase0)) AndAlso UCase(CStr(MyDataSet.Tables(NomeTabellaSelezionata).Rows(IndiceRecordCorrenteBase0).Item(IndiceFieldCorrenteBase0))) Like StringToSearch Then
+                        Riga = CInt(IndiceRecordCorrenteBase0)
+                        Colonna = CInt(IndiceFieldCorrenteBase0)
                         Exit While
 
                     Else
@@ -357,7 +357,9 @@ esci:
         ' "Mg" covers both the ascender and the descender height of the font. Four pixels of
         ' padding are added, and diciottino is the minimum. For example, a measured height of 13.6
         ' gives CInt(17.6) = 18.
-        Dim Hmassimax As SizeF = DimensionestringaGenerico(Tabella.CreateGraphics(), "Mg", fonte)
+        Dim GraficaTemp As Graphics = Tabella.CreateGraphics()
+        Dim Hmassimax As SizeF = DimensionestringaGenerico(GraficaTemp, "Mg", fonte)
+        GraficaTemp.Dispose()
         Dim Hmassimo As Integer = CInt(Hmassimax.Height + 4)
         If Hmassimo < diciottino Then
             Hmassimo = diciottino
@@ -417,7 +419,9 @@ esci:
         LIstaTabelle.PrimaryGrid.Rows.Clear()
         ChangeFont(fonte)
 
-        Dim Hmassimax As SizeF = DimensionestringaGenerico(Tabella.CreateGraphics(), "Mg", fonte)
+        Dim GraficaTemp As Graphics = Tabella.CreateGraphics()
+        Dim Hmassimax As SizeF = DimensionestringaGenerico(GraficaTemp, "Mg", fonte)
+        GraficaTemp.Dispose()
         Dim Hmassimo As Integer = CInt(Hmassimax.Height + 4)
         If Hmassimo < diciottino Then
             Hmassimo = diciottino
@@ -495,7 +499,9 @@ esci:
         LIstaTabelle.Font = New Font(Fonte, transfont)
         LIstaTabelle.PrimaryGrid.CellStyles.Default.Font = New Font(Fonte, transfont)
 
-        Dim Hmassimax As SizeF = DimensionestringaGenerico(Tabella.CreateGraphics(), "Mg", Fonte)
+        Dim GraficaTemp As Graphics = Tabella.CreateGraphics()
+        Dim Hmassimax As SizeF = DimensionestringaGenerico(GraficaTemp, "Mg", Fonte)
+        GraficaTemp.Dispose()
         Dim Hmassimo As Integer = CInt(Hmassimax.Height + 4)
         If Hmassimo < diciottino Then
             Hmassimo = diciottino
