@@ -31,7 +31,7 @@ Partial Public Class GallaDorForm
         ' Cleanup and saving work on a copy, so the dataset bound to the grid is not altered by
         ' CleanUpDataset.
         MyNewDataSet = LocalDataSet.Copy
-        If File.Exists(LocalDatabaseFileName) Then
+        If File.Exists(LocalDatabaseFileName) AndAlso Array.IndexOf(New String() {"XML", "SDBX", "PRLX", "DLIX", "WDB", "CDB"}, UCase(EstensioneFileSolo9)) >= 0 Then
             Try
                 File.Delete(LocalDatabaseFileName)
             Catch ex As Exception
@@ -73,6 +73,7 @@ Partial Public Class GallaDorForm
         For i = Mydb.EFIDtbTablesCount To 1 Step -1
             If Not (MyDataSet.Tables.Contains(Mydb.EFIDtbTableName(i))) Then
                 Call Mydb.EFIDtbRemoveTable(i)
+                Continue For
             End If
             'TABELLE SPECIALI (SPESSO MOLTO GRANDI E NON UTILI) CHE POSSONO ESSERCI
             Select Case Mydb.EFIDtbTableName(i)
@@ -388,7 +389,7 @@ Partial Public Class GallaDorForm
                 Dim DataGrid_DataGridViewRow As DataGridViewRow
                 For Each DataGrid_DataGridViewRow In Tabella.SelectedRows
                     Try
-                        MyDataSet.Tables(NomeTabellaSelezionata).Rows.RemoveAt(DataGrid_DataGridViewRow.Index)
+                        MyDataSet.Tables(NomeTabellaSelezionata).Rows.Remove(CType(DataGrid_DataGridViewRow.DataBoundItem, DataRowView).Row)
                         OtherChanges = True
                     Catch ex As Exception
                     End Try
@@ -428,7 +429,12 @@ Partial Public Class GallaDorForm
                 NW = Tabella.Columns.Item(SelectedColumn).DataPropertyName
                 NW2 = InputBox("Field's new name (" & NW & ")", "?", NW)
                 If Not (NW2 = "") Then
-                    MyDataSet.Tables(NomeTabellaSelezionata).Columns.Item(NW).ColumnName = NW2
+                    Try
+                        MyDataSet.Tables(NomeTabellaSelezionata).Columns.Item(NW).ColumnName = NW2
+                    Catch ex As DuplicateNameException
+                        MsgBox("Field: '" & NW2 & "' already exists", MsgBoxStyle.OkOnly, "!")
+                        Exit Sub
+                    End Try
                     MyDataSet.Tables(NomeTabellaSelezionata).Columns.Item(NW2).Caption = NW2
                     Call RidimensionaMappaColoriTabellaCorrente()
                     RaiseEvent FieldRenamed()
@@ -567,7 +573,7 @@ Partial Public Class GallaDorForm
         End If
     End Sub
 
-    Private Sub OnUserAddedRow(sender As Object, e As DataGridViewRowEventArgs) Handles Tabella.UserDeletedRow
+    Private Sub OnUserAddedRow(sender As Object, e As DataGridViewRowEventArgs) Handles Tabella.UserAddedRow
         UserModifyingRowFlag = True
     End Sub
 
