@@ -207,12 +207,15 @@ Module DeviceGridHelper
     End Sub
 
     Private selectedTreeGrid As AdvancedDataGridView.TreeGridView
+    Private gridContextMenu As ContextMenuStrip
     Public Sub ShowGridContextMenu(ByVal sender As Object, ByVal e As MouseEventArgs)
         ' The menu is offered only when ResetOptionFlag is 0. When it is 1, AttachGridAndApply
         ' applies the device straight away.
         If StartupModule.ResetOptionFlag = 0 Then
             If e.Button = MouseButtons.Right Then
+                If gridContextMenu IsNot Nothing Then gridContextMenu.Dispose()
                 Dim menu As New ContextMenuStrip
+                gridContextMenu = menu
                 With menu
                     .Items.Clear()
 
@@ -335,6 +338,9 @@ Module DeviceGridHelper
 
                     If tempFile <> "" Then
                         Try
+                            If table.Rows.Count > 0 AndAlso table.Columns.Contains("Notes") AndAlso Not IsDBNull(table.Rows(0)("Notes")) Then
+                                originalText = Text.Encoding.UTF8.GetString(Convert.FromBase64String(CStr(table.Rows(0)("Notes"))))
+                            End If
                             IO.File.WriteAllText(tempFile, originalText)
                             ExecProcess(GET_Directory_Installation_ECT("") & "\Bin\MelvaFen.exe", " /SLAVEMODE /HIDDENNAME """ & tempFile & """", True)
                             editedText = IO.File.ReadAllText(tempFile)
@@ -350,7 +356,12 @@ Module DeviceGridHelper
                                 data.WriteXml(filePath, XmlWriteMode.WriteSchema)
                             End If
                         Catch ax As Exception
-
+                            SuperDebugPrint(ax.Message)
+                            Try
+                                If IO.File.Exists(tempFile) Then IO.File.Delete(tempFile)
+                            Catch
+                            End Try
+                            MsgBox(ax.Message, MsgBoxStyle.Exclamation)
                         End Try
 
                     End If
