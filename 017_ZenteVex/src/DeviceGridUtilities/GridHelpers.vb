@@ -26,6 +26,7 @@ Module GridHelpers
     ''' </summary>
     Private SORT_IN_PROGRESS As Boolean
     Private tabellaSelezionata As AdvancedDataGridView.TreeGridView
+    Private menuCorrente As ContextMenuStrip
 
     ''' <summary>
     ''' A list with one item returns 0 whether or not it is checked. Otherwise this returns the
@@ -223,7 +224,9 @@ Module GridHelpers
         ' The menu is only offered in mode 0; mode 1 goes through SetCurrentTreeGrid instead.
         If ApplicationState.ApplicationState.SystemOfMeasurement = 0 Then
             If e.Button = MouseButtons.Right Then
+                If Not (menuCorrente Is Nothing) Then menuCorrente.Dispose()
                 Dim cmenu As New ContextMenuStrip
+                menuCorrente = cmenu
                 cmenu.Items.Clear()
 
                 cmenu.Items.Add(GetMainMenuItem("frmMainMenu", "applyselecteddevicetoallpagesmenu", Nothing))
@@ -308,12 +311,14 @@ Module GridHelpers
                             ' with an .RTF extension. If this fails, fn stays empty and nothing
                             ' further runs.
                             fn = System.IO.Path.GetTempFileName()
+                            File.Delete(fn)
                             fn = IO.Path.GetDirectoryName(fn) & "\" & IO.Path.GetFileNameWithoutExtension(fn) & ".RTF"
                         Catch ex As Exception
 
                         End Try
                         If fn <> "" Then
                             Try
+                                If Not IsDBNull(dTab.Rows(0)("Notes")) Then oldtext = System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(CStr(dTab.Rows(0)("Notes"))))
                                 File.WriteAllText(fn, oldtext)
                                 CalneZa.ProcessAndWindowModule.ExecProcess(CalneZa.EvneZa.GET_Directory_Installation_ECT("") & "\Bin\MelvaFen.exe", " /SLAVEMODE /HIDDENNAME """ & fn & """", True)
 
@@ -334,6 +339,8 @@ Module GridHelpers
                                 End If
 
                             Catch ex As Exception
+                                GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
+                                MessageBox.Show(ex.Message)
                             End Try
                         End If
                         dset1.Dispose()
