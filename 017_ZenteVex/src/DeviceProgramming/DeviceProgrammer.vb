@@ -491,6 +491,8 @@ ExitForLoop1:
         If bCheckFileOK Then
             'invio il file
             intReturnCheckFile = ExecuteOmniProgram(ownerForm, True, txtFilename, txtModuleEditor, lngAreaAddress, txtFileOption, bytMCU, strTempBinFile, txtCalibrationFileName, lngCalibrationFileInternalAreaAddress, intCalibrationFormat, txtTargetDevice, txtAuxiliaryDevice, instruction_passed_to_omni, arrKeyValuePairs, intMasterIDType, strBaseAddress, strMasterIDProVar, bTempFileCreated, bChecksumOK)
+        Else
+            intReturnCheckFile = ErrorGenericFailure
         End If
         'cancellazione del file temporaneo
         If System.IO.File.Exists(strTempBinFile) Then
@@ -563,6 +565,7 @@ ExitForLoop1:
                 Try
                     bOK = CheckFileWithSRecord(txtCalibrationFile, txtTempBinFile, intDeviceIndex, intCalibrationType, intCalibrationFormat)
                 Catch ex As Exception
+                    GallaNor.CommonModuleAC.SuperDebugPrint(ex.Message)
                     Return False
                 End Try
 
