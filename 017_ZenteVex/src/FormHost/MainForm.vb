@@ -84,7 +84,9 @@ Namespace FormHost
             DeviceGridHelper.DefaultScale = screenInfo.GetScreenBasedMultiplier(Me)
 
             'inizializza la variabile globale di DPIX
-            StartupModule.ScaleFactor = Me.CreateGraphics().DpiX / 96.0!
+            Using g As Graphics = Me.CreateGraphics()
+                StartupModule.ScaleFactor = g.DpiX / 96.0!
+            End Using
 
             'inizializza gli settings standard dipendentemente
             'dal DPIX
