@@ -173,7 +173,7 @@ Module PackageFile
         ' The checksum is the plain sum of every byte before it, and only its low two bytes are
         ' stored. For example, a sum of 70000 is stored as 4464.
         For nContor = 0 To UBound(byFlNewIdxComposed)
-            nCkSumTmp = nCkSumTmp + byFlNewIdxComposed(nContor)
+            nCkSumTmp = (nCkSumTmp + byFlNewIdxComposed(nContor)) And &HFFFF
         Next nContor
 
         Call IntToBytes(nCkSumTmp, 4, byDat)
@@ -310,7 +310,7 @@ Module PackageFile
                 ' This recomputes the sum the same way the writer does, over everything before the
                 ' checksum, and compares only the low 16 bits.
                 For nCid = 0 To UBound(byCkSumData)
-                    nCkSum = nCkSum + byCkSumData(nCid)
+                    nCkSum = (nCkSum + byCkSumData(nCid)) And &HFFFF
                 Next nCid
                 Call IntToBytes(nCkSum, 4, byLV)
                 nCkSumCalc = BitConverter.ToUInt16(byLV, 0)
@@ -342,7 +342,7 @@ Module PackageFile
                                 ' Nomi dei file
                                 For lRep = 0 To lNumFiles - 1
                                     System.Array.ConstrainedCopy(byFileContent, lBkPtr, byFN, 0, UBound(byFN) + 1)
-                                    lBkPtr = lBkPtr + UBound(byFN)
+                                    lBkPtr = lBkPtr + UBound(byFN) + 1
                                     sName = PadFixedWidth("", 128)
                                     sName = System.Text.Encoding.GetEncoding(1252).GetString(byFN).Trim()
 
@@ -398,7 +398,7 @@ Module PackageFile
                                 Else
                                     For lRep = 0 To lNumFiles - 1
                                         System.Array.ConstrainedCopy(byFileContent, lBkPtr, byFN, 0, UBound(byFN) + 1)
-                                        lBkPtr = lBkPtr + UBound(byFN)
+                                        lBkPtr = lBkPtr + UBound(byFN) + 1
                                         sName = PadFixedWidth("", 128)
                                         sName = System.Text.Encoding.GetEncoding(1252).GetString(byFN)
                                         strFileNames(lRep) = Trim(sName)
