@@ -1035,14 +1035,14 @@ Partial Public Class frmCRPManager
                         If ListaDevice.Rows(j).Selected Then ListaDevice.Rows(j).Selected = False
                     End If
                 Next
-                ListaDevice.SelectedRows(0).Selected = True
+                If i >= 0 Then ListaDevice.Rows(i).Selected = True
                 CorreggiRappresentazioneVerticalScrollBarDataGridView(ListaDevice)
                 ListaDevice.Enabled = True
                 If ListaBin.Rows.Count > 1 Then
 
                     ' Val(Tag) is 0 both after the reset in LoadChangeBin and when Tag holds a
                     ' file name that does not start with digits.
-                    If CDbl(Val(ListaBin.Tag)) = 0 Then
+                    If Not TypeOf ListaBin.Tag Is String AndAlso CDbl(Val(ListaBin.Tag)) = 0 Then
                         Try
                             ListaBin.CurrentCell = ListaBin.Rows(1).Cells(1)
                             ListaBin.Tag = 1
