@@ -250,7 +250,7 @@ Partial Public Class frmCustomTools
         ListaDevice.Enabled = False
 
         ListaDevice.Columns.Item("ValueColumn").HeaderText = DeviceGridHelper.GetLocalizedMenuText("Common", "COLUMN_DEVICE_NAME", Nothing)
-        ListaDevice.Columns.Item("ELF").HeaderText = DeviceGridHelper.GetLocalizedMenuText("Common", " COLUMN_DEVICE_ELF_NAME", Nothing)
+        ListaDevice.Columns.Item("ELF").HeaderText = DeviceGridHelper.GetLocalizedMenuText("Common", "COLUMN_DEVICE_ELF_NAME", Nothing)
         ListaDevice.Columns.Item("DeviceDescription").HeaderText = DeviceGridHelper.GetLocalizedMenuText("Common", "COLUMN_DEVICE_DESCRIPTION", Nothing)
 
 
