@@ -936,14 +936,20 @@ Public Class frmDiagSelection
                     If TabDiagOUT.Select("ID = 3").Length > 0 Then
                         MFIO.Enabled = True
                         TipoAzione = 3 'Default per autom.Se pulsante disattivato
+                        TipoAzione_string = MFIO.Text
+                        DActionsGrid.TopLeftHeaderCell.Value = MFIO.Text
                     End If
                     If TabDiagOUT.Select("ID = 2").Length > 0 Then
                         IGN.Enabled = True
                         TipoAzione = 2 'Default per autom.Se pulsante disattivato
+                        TipoAzione_string = IGN.Text
+                        DActionsGrid.TopLeftHeaderCell.Value = IGN.Text
                     End If
                     If TabDiagOUT.Select("ID = 1").Length > 0 Then
                         INJ.Enabled = True
                         TipoAzione = 1 'Default per autom.Se pulsante disattivato
+                        TipoAzione_string = INJ.Text
+                        DActionsGrid.TopLeftHeaderCell.Value = INJ.Text
                     End If
 
                 End If
@@ -1074,7 +1080,7 @@ Public Class frmDiagSelection
 
                     TabDiagOutRows = TabDiagOUT.Select("ID=" & Str(TipoAzione), "Output ASC")
 
-                Else
+                ElseIf TabDiagOUT.Rows.Count > 0 Then
 
                     ReDim TabDiagOutRows(0)
                     TabDiagOutRows(0) = TabDiagOUT.Rows(0)
