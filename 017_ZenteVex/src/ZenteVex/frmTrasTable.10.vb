@@ -36,8 +36,8 @@ Partial Public Class frmTrasTable
 
             If NomeDeviceFromXML <> "" Then
 
-                ' Only the XML name is upper-cased; the selected file name is compared as is.
-                If NomeDeviceFromXML.ToUpper <> System.IO.Path.GetFileName(DeviceFileFullPathWithMultiDeviceIDIFRequired) Then
+                ' Both the XML name and the selected file name are upper-cased before comparing.
+                If NomeDeviceFromXML.ToUpper <> System.IO.Path.GetFileName(DeviceFileFullPathWithMultiDeviceIDIFRequired).ToUpper Then
 
                     Dim Parlist() As String = {NomeDeviceFromXML, System.IO.Path.GetFileName(DeviceFileFullPathWithMultiDeviceIDIFRequired)}
 
