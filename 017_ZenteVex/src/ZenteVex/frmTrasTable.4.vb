@@ -21,6 +21,7 @@ Namespace ZenteVex
             ' while this refresh is still running does nothing.
             If Not _isInitialized Then
                 _isInitialized = True
+                Try
 
                 ' The option flags are reset on every refresh. Only the branches below that apply
                 ' turn them back on.
@@ -268,7 +269,7 @@ Namespace ZenteVex
                                     ' Item call reads them. S-record saving is offered only when
                                     ' all three values are non-empty.
                                     If (vvy(0).Table.Columns.Contains("SRecordStartAddress") And vvy(0).Table.Columns.Contains("SRecordMaxSize") And vvy(0).Table.Columns.Contains("SRecordFill")) Then
-                                        If CStr(vvy(0).Item("SRecordStartAddress")) <> "" And CStr(vvy(0).Item("SRecordMaxSize")) <> "" And CStr(vvy(0).Item("SRecordFill")) <> "" Then
+                                        If vvy(0).Item("SRecordStartAddress").ToString() <> "" And vvy(0).Item("SRecordMaxSize").ToString() <> "" And vvy(0).Item("SRecordFill").ToString() <> "" Then
                                             SaveMainCalibrationSRecord.Enabled = True
                                             ProgrammingConstants.IsEnabledOptionThree = True
                                         End If
@@ -326,7 +327,7 @@ Namespace ZenteVex
                                     End If
 
                                     If (vvy(0).Table.Columns.Contains("SRecordStartAddress") And vvy(0).Table.Columns.Contains("SRecordMaxSize") And vvy(0).Table.Columns.Contains("SRecordFill")) Then
-                                        If CStr(vvy(0).Item("SRecordStartAddress")) <> "" And CStr(vvy(0).Item("SRecordMaxSize")) <> "" And CStr(vvy(0).Item("SRecordFill")) <> "" Then
+                                        If vvy(0).Item("SRecordStartAddress").ToString() <> "" And vvy(0).Item("SRecordMaxSize").ToString() <> "" And vvy(0).Item("SRecordFill").ToString() <> "" Then
                                             SaveSetupCalibrationSRecord.Enabled = True
                                             ProgrammingConstants.IsEnabledOptionThree = True
                                         End If
@@ -396,7 +397,7 @@ Namespace ZenteVex
 
 
                                             If (vvy(0).Table.Columns.Contains("SRecordStartAddress") And vvy(0).Table.Columns.Contains("SRecordMaxSize") And vvy(0).Table.Columns.Contains("SRecordFill")) Then
-                                                If CStr(vvy(0).Item("SRecordStartAddress")) <> "" And CStr(vvy(0).Item("SRecordMaxSize")) <> "" And CStr(vvy(0).Item("SRecordFill")) <> "" Then
+                                                If vvy(0).Item("SRecordStartAddress").ToString() <> "" And vvy(0).Item("SRecordMaxSize").ToString() <> "" And vvy(0).Item("SRecordFill").ToString() <> "" Then
                                                     SalvaSRecord_B.Enabled = True
                                                 End If
                                             End If
@@ -612,6 +613,10 @@ Namespace ZenteVex
 
                 ' Laid out last, after every Visible flag above has been set.
                 LayoutCommandRows()
+                Catch
+                    _isInitialized = False
+                    Throw
+                End Try
             End If
         End Sub
 
