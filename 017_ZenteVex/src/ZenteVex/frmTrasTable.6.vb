@@ -115,7 +115,7 @@ Partial Public Class frmTrasTable
                                                                                   selectDeviceWhere,
                                                                                   selectDeviceWhat,
                                                                                   False,
-                                                                                  Nothing)
+                                                                                  SupplementalColumns)
 
         End Select
 
