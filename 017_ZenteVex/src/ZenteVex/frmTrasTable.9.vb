@@ -732,7 +732,7 @@ Partial Public Class frmTrasTable
 
             ' The combo item is navigated to directly, without first taking the tree's form of the
             ' path as the Enter key does.
-            Dim selecteditem As String = CStr(CType(sender, System.Windows.Forms.ComboBox).Items.Item(CType(sender, System.Windows.Forms.ComboBox).SelectedIndex))
+            Dim selecteditem As String = CStr(CType(sender, System.Windows.Forms.ComboBox).SelectedItem)
 
 
             If Directory.Exists(selecteditem) Then
