@@ -358,7 +358,7 @@ Partial Public Class frmTrasTable
                         file_ext = file_ext.Substring(1, file_ext.Length() - 1).ToUpper()
                     End If
                     ' The row lookup and the S19 conditions are the same as in the firmware save.
-                    Dim memmap As DataRow() = ProgrammingConstants.SharedDataSet.Tables("MemoryMap").Select("ID='" + file_ext + "'")
+                    Dim memmap As DataRow() = If(ProgrammingConstants.SharedDataSet IsNot Nothing AndAlso ProgrammingConstants.SharedDataSet.Tables.Contains("MemoryMap"), ProgrammingConstants.SharedDataSet.Tables("MemoryMap").Select("ID='" + file_ext + "'"), New DataRow() {})
                     If (memmap.Length > 0) AndAlso ((memmap(0).Table.Columns.Contains("SRecordStartAddress")) And
                           (memmap(0).Table.Columns.Contains("SRecordMaxSize")) And
                           (memmap(0).Table.Columns.Contains("SRecordFill")) And
