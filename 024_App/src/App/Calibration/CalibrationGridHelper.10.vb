@@ -239,7 +239,7 @@ Devicename, _
                             Else
 
                                 Call CalibrationUi.CalibrationStateReset.ResetCalibrationMenu(CalibrationMenus(e))
-                                Dim item1() As String = {Calibrations(e).BasicCalibrationInfo.Devicename}
+                                Dim item1() As String = {Devicename}
                                 Select Case MessageDisplay.MessageService.ShowMessage(AppForms.AppRoot.MainForms.MainWindow, CalibrationEditor.ApplicationModule.SettingsDataSet, CalibrationEditor.ApplicationModule.CalibrationDataSet, LanguageCode, MsgBoxStyle.OkOnly, 176, item1)
 
                                 End Select
