@@ -160,10 +160,10 @@ Namespace App.Calibration
                             ReDim Preserve CalibrationGlobals.Calibrations(ICT).CalibrationDescription1Based(ind_label + 1)
                         End If
                         ' Trim drops that same leading space, so LanguageId 2 looks up column
-                        ' "DescL2". When the column is missing the description is blank. CStr
-                        ' throws on a DBNull cell.
+                        ' "DescL2". When the column is missing the description is blank. A
+                        ' DBNull cell also gives a blank description.
                         If dt.Tables("MemoryMap").Columns.Contains("DescL" & Trim(Str(CalibrationGlobals.LanguageId))) Then
-                            CalibrationGlobals.Calibrations(ICT).CalibrationDescription1Based(ind_label) = CStr(MemoryMapDataRowArray2_EditableArray(ind_label - 1).Item("DescL" & Trim(Str(CalibrationGlobals.LanguageId))))
+                            CalibrationGlobals.Calibrations(ICT).CalibrationDescription1Based(ind_label) = System.Convert.ToString(MemoryMapDataRowArray2_EditableArray(ind_label - 1).Item("DescL" & Trim(Str(CalibrationGlobals.LanguageId))))
                         Else
                             CalibrationGlobals.Calibrations(ICT).CalibrationDescription1Based(ind_label) = ""
                         End If
@@ -235,8 +235,8 @@ Namespace App.Calibration
                                                 CalibrationGlobals.Calibrations(ICT).Parola_richiesta, _
                                                 parola_offset, t1, _
                                                 tempPasswordField, _
-                                                strOwnNomeDescrittoreCollVar, _
                                                 MemoryMapFileName_W, XMLFileNameMemoryMap_W, XMLFileName_W, _
+                                                strOwnNomeDescrittoreCollVar, _
                                                 IndSupPassPhr_param) Then
                                 ' When the descriptor lookup raised IndSupPassPhr_param no message
                                 ' is shown here, but the error flag is still set.
@@ -283,8 +283,8 @@ Namespace App.Calibration
                                     CalibrationGlobals.Calibrations(ICT).Parola_richiesta, _
                                     parola_offset, t1, _
                                     tempPasswordField, _
-                                    strOwnNomeDescrittoreCollVar, _
                                     MemoryMapFileName_W, XMLFileNameMemoryMap_W, XMLFileName_W, _
+                                    strOwnNomeDescrittoreCollVar, _
                                     IndSupPassPhr_param) Then
                                     If IndSupPassPhr_param Then
                                     Else
