@@ -134,7 +134,7 @@ Partial Module CalibrationGridHelper
                     ' A single bad row abandons the whole choice. The result stays False and
                     ' cancelled is left untouched, so callers can tell this apart from a user
                     ' cancel. startAddress and endAddress may already hold values from the scan.
-                    If bInvalidArea = False Then
+                    If bInvalidArea = False And Not (lstAreas.Count = 0 And CalibrationEditor.ApplicationModule.IsDirty = True) Then
                         ' With unsaved changes the first area is taken without asking, so the user
                         ' is never shown the list while the editor is dirty.
                         If lstAreas.Count = 1 Or CalibrationEditor.ApplicationModule.IsDirty = True Then
@@ -361,9 +361,9 @@ Partial Module CalibrationGridHelper
         If m_bCalibrationFromFile = True Then
             DeviceCalibrationFlags(deviceIndex) = False
         End If
-        ' The result is the stored per-device flag, not a local. When nothing in this call sets or
-        ' clears it, the value from an earlier call is returned.
-        LoadCalibrationDescriptions = DeviceCalibrationFlags(deviceIndex)
+        ' The result is True when set earlier in this call, otherwise the stored per-device flag.
+        ' When nothing in this call sets or clears it, the value from an earlier call is returned.
+        LoadCalibrationDescriptions = LoadCalibrationDescriptions Or DeviceCalibrationFlags(deviceIndex)
         AppState.CalibrationGlobals.CalibrationMenus(deviceIndex).Enabled = True
     End Function
 
