@@ -79,7 +79,8 @@ Partial Module CalibrationGridHelper
                         cdesccca = .riga(2).VarName + " (" & Trim(Str(.riga(3).MinEdit)) + " - " + Trim(Str(.riga(3).MaxEdit)) + ")"
                         local_INF = Calibrations(FileIndex).limiticalcolati(e_limit.minOfChart)
                         local_SUP = Calibrations(FileIndex).limiticalcolati(e_limit.MaxOfChart)
-                        ' The prompt repeats while temp exceeds 65535. With OFF_TAB_VALUES the
+                        ' The prompt repeats while temp lies outside 0..65535 or temp_num is
+                        ' negative. With OFF_TAB_VALUES the
                         ' method exits instead, and otherwise a message is shown before the next
                         ' prompt. A True flag from the prompt ends the method before anything is
                         ' written.
@@ -111,7 +112,7 @@ Partial Module CalibrationGridHelper
                             ' prompt.
                             temp = 3840000000.0# / (local_scale_factor_x_X1 * (local_SUP - local_INF) * local_scale_factor_y_2)
                             temp_num = temp * local_scale_factor_x_X1 * local_INF * local_scale_factor_y_2 / 15000000.0#
-                            If temp > 65535 Then
+                            If temp < 0 Or temp > 65535 Or temp_num < 0 Then
                                 If OFF_TAB_VALUES Then
                                     Exit Sub
                                 Else
@@ -123,8 +124,8 @@ Partial Module CalibrationGridHelper
                         Loop
                         ' This splits temp into a high byte and a low byte, and any fraction is
                         ' rounded by CByte. For example, 4800 gives 18 and 192, because 18 * 256 =
-                        ' 4608. The split needs temp to lie in 0..65535, and only the upper bound
-                        ' is tested in the loop.
+                        ' 4608. The split needs temp to lie in 0..65535, and both bounds are
+                        ' tested in the loop.
                         app_Byte = CByte(Int(temp / 256))
                         app_Byte2 = CByte(temp - app_Byte * 256)
 
@@ -550,7 +551,8 @@ Partial Module CalibrationGridHelper
                                            .riga(2).Unita, .riga(2).Scaling, .riga(3).MinEdit, .riga(3).MaxEdit, _
                                            valore_scelto_convertito, OFF_TAB_VALUES, strNewValue)
                             If valore_scelto_convertito Then Exit Sub
-                        Loop While valore_scelto > 65535
+                            If OFF_TAB_VALUES And valore_scelto * 10 ^ (.riga(3).XD2) > 65535 Then Exit Sub
+                        Loop While valore_scelto > 65535 Or valore_scelto * 10 ^ (.riga(3).XD2) > 65535
                         ' Example: 3.14159 with XD2 = 2 gives 314.159. When XD1 is not 2 the sign
                         ' is dropped, and the split gives bytes 1 and CByte(58.159) = 58. When XD1
                         ' = 2, CLng rounds to a whole number and the result passes through
