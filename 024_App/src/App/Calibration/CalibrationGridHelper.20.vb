@@ -181,7 +181,7 @@ Namespace App.Calibration
                     Case 1
                         ' Only type 1 objects whose FactoryName is among the formula variables are
                         ' read; other entries keep whatever RicavaVariabiliFormule stored.
-                        If DictionaryOfCalibrationValues.ContainsKey(DirectCast(AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).OGGETTI_ARRAY(obi), OggettoDescrittoreClass).FactoryName) Then
+                        If DictionaryOfCalibrationValues IsNot Nothing AndAlso DictionaryOfCalibrationValues.ContainsKey(DirectCast(AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).OGGETTI_ARRAY(obi), OggettoDescrittoreClass).FactoryName) Then
                             ' The upper bound 3 gives four bytes, indices 0 to 3, which is exactly
                             ' what BitConverter.ToSingle and BitConverter.ToUInt32 read from
                             ' offset 0.
@@ -190,9 +190,8 @@ Namespace App.Calibration
                             AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).Leggi_1_valore_per_oggetto(AppState2.CalibrationEditorModule.IsOnline, IndiceDispositivo, AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).OGGETTI_ARRAY(obi), ValoreDaTabellaAByte, AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).BasicCalibrationInfo.Devicename, AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), BranchedOrEnd)
                             With DirectCast(AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).OGGETTI_ARRAY(obi), OggettoDescrittoreClass)
                                 If (.FloatValue And .BytesSingolaVar = 4) Then
-                                    ' Only four-byte float objects keep a fractional engineering
-                                    ' value; every other width goes through the integer path and
-                                    ' ends up as a whole number.
+                                    ' Four-byte float objects are decoded as Single; every other
+                                    ' width goes through the integer path.
                                     Dim Valore As Single = BitConverter.ToSingle(ValoreDaTabellaAByte, 0)
                                     Dim ValoreEng As Double = .riga(2).Scaling.IngOrigToScaledIng_X_Single(Valore)
                                     DictionaryOfCalibrationValues(DirectCast(AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).OGGETTI_ARRAY(obi), OggettoDescrittoreClass).FactoryName).Value = ValoreEng
@@ -208,12 +207,9 @@ Namespace App.Calibration
                                         Dim ValoreByte As Byte = CByte(Valore)
                                         ValoreEng = .riga(2).Scaling.Bintoing_X(ValoreByte, .BytesSingolaVar, .Signed)
                                     End If
-                                    ' CUInt rounds half to even and throws OverflowException
-                                    ' outside 0 to 4294967295, so an engineering value of 12.5 is
-                                    ' stored as 12, 13.5 as 14, and a negative result throws
-                                    ' instead of being stored.
-                                    Valore = CUInt(ValoreEng)
-                                    DictionaryOfCalibrationValues(DirectCast(AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).OGGETTI_ARRAY(obi), OggettoDescrittoreClass).FactoryName).Value = Valore
+                                    ' The scaled engineering value is stored as is, so fractional
+                                    ' and negative results are kept.
+                                    DictionaryOfCalibrationValues(DirectCast(AppState.CalibrationGlobals.Calibrations(IndiceDispositivo).OGGETTI_ARRAY(obi), OggettoDescrittoreClass).FactoryName).Value = ValoreEng
                                 End If
                             End With
                         End If
