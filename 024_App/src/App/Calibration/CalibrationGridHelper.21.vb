@@ -50,7 +50,7 @@ Partial Module CalibrationGridHelper
       CalibrationMenus(key_gruppo).Grid_Filter.SetCelltext(0, 0, "", "")
 
       ' ---------- RIEMPIE LA VETTORE PER LA GESTIONE INTERNA -------------------
-      CalibrationEditor.ApplicationModule.ContentArray.Dimensioni_vettore_visualizzato(0, .Bp1Count, Calibrations(key_gruppo).GridTotRows, Calibrations(key_gruppo).GridTotCols)
+      CalibrationEditor.ApplicationModule.ContentArray.Dimensioni_vettore_visualizzato(1, .Bp1Count, Calibrations(key_gruppo).GridTotRows, Calibrations(key_gruppo).GridTotCols)
 
       ResetVectors(key_gruppo)
       ColorTableHeaders(key_gruppo, indice_oggetto)
@@ -249,16 +249,17 @@ Partial Module CalibrationGridHelper
         CalibrationMenus(key_gruppo).Grid_Filter.SetCelltext(0, CicloContatore + 1, Trim(Str((CicloContatore + 1))), "")
         ' memorizza default
         If Not ReadPackedValue(key_gruppo, Calibrations(key_gruppo).OGGETTI_ARRAY(indice_oggetto), .byte_inizio.QByte + (CicloContatore + RaggruppaBp2) * 2, Calibrations(key_gruppo).BasicCalibrationInfo.Devicename, Calibrations(key_gruppo).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), byte_temp, SistemaNumerazione) Then
+          byte_temp = 0
         End If
-        ' The result of ReadPackedValue is not checked, so whatever byte_temp holds afterwards is
-        ' converted and stored.
+        ' When ReadPackedValue fails, the element is converted and stored as 0, as in the table
+        ' loader.
         CaricatoComeDouble = CDbl(ConvertRawValue(byte_temp, .riga(3), .BytesSingolaVar, .Signed))
         '' memorizza dato numerico nel vettore
         ' 1 indica che è una word, quindi tutta la lunghezza della riga (.Bp1Count)
-        CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(key_gruppo, 1, CicloContatore + 1) = CInt(byte_temp)
+        CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(key_gruppo, 1, CicloContatore + 1) = BitConverter.ToInt32(BitConverter.GetBytes(byte_temp), 0)
         ' Displayed and default vectors get the same raw value, so right after loading no cell
         ' differs from its default.
-        CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(key_gruppo, 1, CicloContatore + 1) = CInt(byte_temp)
+        CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(key_gruppo, 1, CicloContatore + 1) = BitConverter.ToInt32(BitConverter.GetBytes(byte_temp), 0)
 
         SetCellDisplayValue(key_gruppo, 1, CicloContatore + 1, CaricatoComeDouble, indice_oggetto, 3)
       Next
