@@ -49,7 +49,11 @@ Partial Module CalibrationGridHelper
 		If LoadObjectDescriptor(Devi, k) Then
 			If Calibrations(Devi).OGGETTI_ARRAY(k).Bp1SharedAxes_Index > -1 Then
 				Call LoadObjectDescriptor(Devi, Calibrations(Devi).OGGETTI_ARRAY(k).Bp1SharedAxes_Index)
+			Else
+				Exit Sub
 			End If
+		Else
+			Exit Sub
 		End If
 		BpShared = Calibrations(Devi).OGGETTI_ARRAY(Calibrations(Devi).OGGETTI_ARRAY(k).Bp1SharedAxes_Index)
 
@@ -96,14 +100,15 @@ Partial Module CalibrationGridHelper
 			' Breakpoint i sits at start + i * BytesSingolaVar. For example, with 2 bytes per
 			' value, breakpoint 3 starts at byte offset 6.
 			If Not ReadPackedValue(Devi, BpShared, BpShared.byte_inizio.QByte + i * BpShared.BytesSingolaVar, Calibrations(Devi).BasicCalibrationInfo.Devicename, Calibrations(Devi).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), HexDato, usa_flag_condivisa) Then
+				HexDato = 0
 			End If
 
 			v2 = ConvertRawValue(HexDato, BpShared.riga(3), BpShared.BytesSingolaVar, BpShared.Signed)
-			' CInt throws OverflowException for a raw value above Integer.MaxValue.
-			VectorView.Vettore_visualizzato(Devi, 0, i + 1) = CInt(HexDato)
+			' The low 32 bits of the raw value are kept as an Integer.
+			VectorView.Vettore_visualizzato(Devi, 0, i + 1) = BitConverter.ToInt32(BitConverter.GetBytes(HexDato), 0)
 			' The default takes the same raw value as the displayed one, so no cell starts out as
 			' changed.
-			VectorView.Vettore_default(Devi, 0, i + 1) = CInt(HexDato)
+			VectorView.Vettore_default(Devi, 0, i + 1) = BitConverter.ToInt32(BitConverter.GetBytes(HexDato), 0)
 			Call SetCellDisplayValue(Devi, 0, i + 1, v2, k, 3)
 		Next i
 
