@@ -102,9 +102,10 @@ Partial Module CalibrationGridHelper
         For i = 0 To CType(oggetto_link, OggettoDescrittoreClass).Bp1Count - 1
 
             ' Each axis element sits at QByte + i * BytesSingolaVar; for example QByte 100, 2
-            ' bytes, i = 3 gives 106. The Boolean result does not change the flow, so the loop
-            ' goes on with whatever tmp_long holds.
+            ' bytes, i = 3 gives 106. A failed read shows 0 for that element, as the value row
+            ' does.
             If ReadPackedValue(idx_campo, oggetto_link, CType(oggetto_link, OggettoDescrittoreClass).byte_inizio.QByte + i * CType(oggetto_link, OggettoDescrittoreClass).BytesSingolaVar, CalibrationGlobals.Calibrations(idx_campo).BasicCalibrationInfo.Devicename, CalibrationGlobals.Calibrations(idx_campo).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), tmp_long, UtilizzareValoriTemp) = False Then
+                tmp_long = 0
             End If
 
             ' The axis is converted with the linked object's row 3 format, while the values below
@@ -114,8 +115,8 @@ Partial Module CalibrationGridHelper
 
             ' Column 0 holds the header, so element i goes to column i + 1. The displayed and
             ' default arrays get the same raw value, so they match after a load.
-            ApplicationModule.ContentArray.Vettore_visualizzato(idx_campo, 0, i + 1) = CInt(tmp_long)
-            ApplicationModule.ContentArray.Vettore_default(idx_campo, 0, (i + 1)) = CInt(tmp_long)
+            ApplicationModule.ContentArray.Vettore_visualizzato(idx_campo, 0, i + 1) = BitConverter.ToInt32(BitConverter.GetBytes(tmp_long), 0)
+            ApplicationModule.ContentArray.Vettore_default(idx_campo, 0, (i + 1)) = BitConverter.ToInt32(BitConverter.GetBytes(tmp_long), 0)
 
             'set del refrence value
             SetCellDisplayValue(idx_campo, 0, i + 1, tmp_valore, idx_oggetto, 3)
