@@ -110,9 +110,10 @@ Partial Module CalibrationGridHelper
         ' X-axis points go to row 0, columns 1..Bp1Count of the axis object. The address steps by
         ' the axis object's element size.
         For i = 0 To CType(oggetto_X_Asse, OggettoDescrittoreClass).Bp1Count - 1
-            ' A False return is ignored. The cell is filled from whatever word holds after the
-            ' call.
+            ' A False return shows the cell as 0, as for an unreadable table cell further
+            ' down.
             If Not (ReadPackedValue(Indice, oggetto_X_Asse, CType(oggetto_X_Asse, OggettoDescrittoreClass).byte_inizio.QByte + i * CType(oggetto_X_Asse, OggettoDescrittoreClass).BytesSingolaVar, Calibrations(Indice).BasicCalibrationInfo.Devicename, Calibrations(Indice).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, word, readOnlyFlag)) Then
+                word = 0
 
 
             End If
@@ -137,6 +138,7 @@ Partial Module CalibrationGridHelper
         ' rows 1 onward.
         For i = 0 To CType(oggetto_Y_Asse, OggettoDescrittoreClass).Bp1Count - 1
             If Not (ReadPackedValue(Indice, oggetto_Y_Asse, CType(oggetto_Y_Asse, OggettoDescrittoreClass).byte_inizio.QByte + i * CType(oggetto_Y_Asse, OggettoDescrittoreClass).BytesSingolaVar, Calibrations(Indice).BasicCalibrationInfo.Devicename, Calibrations(Indice).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, word, readOnlyFlag)) Then
+                word = 0
 
             End If
 
