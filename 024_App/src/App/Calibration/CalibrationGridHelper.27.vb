@@ -193,8 +193,8 @@ Namespace App.Calibration
             bp2DispStatName = AppState.CalibrationGlobals.Calibrations(i).OGGETTI_ARRAY(ind).riga(4).StatTabOFactoryName
 
             'abilita animazione esterna solo se entrambi gli assi sono validi
-            If AppState.CalibrationGlobals.Calibrations(i).BasicCalibrationInfo.TabelType = TipoTabella.ECUTable _
-                  Or AppState.CalibrationGlobals.Calibrations(i).BasicCalibrationInfo.TabelType = TipoTabella.UserCustomizedTable _
+            If (AppState.CalibrationGlobals.Calibrations(i).BasicCalibrationInfo.TabelType = TipoTabella.ECUTable _
+                  Or AppState.CalibrationGlobals.Calibrations(i).BasicCalibrationInfo.TabelType = TipoTabella.UserCustomizedTable) _
                   And AppState.CalibrationGlobals.Calibrations(i).ECTCommObj.StoElfNameValidoRigido(AppState.CalibrationGlobals.Calibrations(i).CanaliAnimazioni(1).DbMisBasePuro_get(), bp1DispStatName) _
                   And AppState.CalibrationGlobals.Calibrations(i).ECTCommObj.StoElfNameValidoRigido(AppState.CalibrationGlobals.Calibrations(i).CanaliAnimazioni(1).DbMisBasePuro_get(), bp2DispStatName) _
                   And Not AppState.CalibrationGlobals.Calibrations(i).OGGETTI_ARRAY(ind).ThreeD_type Then
