@@ -44,6 +44,10 @@ Partial Module CalibrationGridHelper
                 End If
             End If
 
+            If AppState.CalibrationGlobals.Calibrations(OggettoIndex).OGGETTI_ARRAY(Ind).Bp1SharedAxes_Index < 0 OrElse AppState.CalibrationGlobals.Calibrations(OggettoIndex).OGGETTI_ARRAY(Ind).Bp2SharedAxes_Index < 0 Then
+                Exit Sub
+            End If
+
             ' First axis: its Bp1Count entries go into row 0, starting at column 1.
             Dim LastOggetto As CalneZa.OggettoDescrittoreClass = AppState.CalibrationGlobals.Calibrations(OggettoIndex).OGGETTI_ARRAY(AppState.CalibrationGlobals.Calibrations(OggettoIndex).OGGETTI_ARRAY(Ind).Bp1SharedAxes_Index)
             ' Second axis: its Bp1Count entries go into column 0, starting at row 1.
@@ -81,22 +85,23 @@ Partial Module CalibrationGridHelper
 
             For j = 0 To LastOggetto.Bp1Count - 1
 
-                ' The returned flag does not change the flow, so conversion and storage below run
-                ' whether or not the read reported success. The byte offset is QByte +
+                ' A failed read leaves a raw value of 0; conversion and storage below run
+                ' either way. The byte offset is QByte +
                 ' j*BytesSingolaVar. For example, with QByte=100 and BytesSingolaVar=2, j=3 reads
                 ' at 106.
                 If ReadPackedValue(OggettoIndex, LastOggetto, LastOggetto.byte_inizio.QByte + j * LastOggetto.BytesSingolaVar, AppState.CalibrationGlobals.Calibrations(OggettoIndex).BasicCalibrationInfo.Devicename, AppState.CalibrationGlobals.Calibrations(OggettoIndex).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), xxx, LetturaAzgg) Then
 
                 Else
+                    xxx = 0
                 End If
                 ' Axis values convert with the format in riga(3), table values with riga(2).
                 valore = ConvertRawValue(xxx, LastOggetto.riga(3), LastOggetto.BytesSingolaVar, LastOggetto.Signed)
 
-                ' CInt raises OverflowException when a raw ULong is above Integer.MaxValue, so raw
-                ' values must fit in Integer. Displayed and default copies start equal, so a
+                ' The low 32 bits of the raw value are kept as an Integer. Displayed and default
+                ' copies start equal, so a
                 ' freshly loaded table shows no edits.
-                CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(OggettoIndex, 0, j + 1) = CInt(xxx)
-                CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(OggettoIndex, 0, j + 1) = CInt(xxx)
+                CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(OggettoIndex, 0, j + 1) = BitConverter.ToInt32(BitConverter.GetBytes(xxx), 0)
+                CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(OggettoIndex, 0, j + 1) = BitConverter.ToInt32(BitConverter.GetBytes(xxx), 0)
 
                 SetCellDisplayValue(OggettoIndex, 0, j + 1, valore, Ind, 3)
 
@@ -110,11 +115,12 @@ Partial Module CalibrationGridHelper
                 If ReadPackedValue(OggettoIndex, LastOggetto_asse_DX, LastOggetto_asse_DX.byte_inizio.QByte + j * LastOggetto_asse_DX.BytesSingolaVar, AppState.CalibrationGlobals.Calibrations(OggettoIndex).BasicCalibrationInfo.Devicename, AppState.CalibrationGlobals.Calibrations(OggettoIndex).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), xxx, LetturaAzgg) Then
 
                 Else
+                    xxx = 0
                 End If
                 valore = ConvertRawValue(xxx, LastOggetto_asse_DX.riga(3), LastOggetto_asse_DX.BytesSingolaVar, LastOggetto_asse_DX.Signed)
 
-                CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(OggettoIndex, j + 1, 0) = CInt(xxx)
-                CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(OggettoIndex, j + 1, 0) = CInt(xxx)
+                CalibrationEditor.ApplicationModule.ContentArray.Vettore_visualizzato(OggettoIndex, j + 1, 0) = BitConverter.ToInt32(BitConverter.GetBytes(xxx), 0)
+                CalibrationEditor.ApplicationModule.ContentArray.Vettore_default(OggettoIndex, j + 1, 0) = BitConverter.ToInt32(BitConverter.GetBytes(xxx), 0)
 
                 SetCellDisplayValue(OggettoIndex, j + 1, 0, valore, Ind, 4)
 
