@@ -88,7 +88,7 @@ Partial Module CalibrationGridHelper
             ' Each axis point sits at QByte + ii * BytesSingolaVar of the shared table. With QByte
             ' 100, 2 bytes per value and ii = 3, the offset is 106.
             If Not ReadPackedValue(i_cal, v_user_cal_class1, DirectCast(v_user_cal_class1, OggettoDescrittoreClass).byte_inizio.QByte + ii * DirectCast(v_user_cal_class1, OggettoDescrittoreClass).BytesSingolaVar, AppState.CalibrationGlobals.Calibrations(i_cal).BasicCalibrationInfo.Devicename, AppState.CalibrationGlobals.Calibrations(i_cal).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, value_shared, click) Then
-
+                value_shared = 0
             End If
 
             ' The axis is scaled with the shared table's riga(3). The values below use this
@@ -96,10 +96,10 @@ Partial Module CalibrationGridHelper
             valore_riga_intervallo1 = ConvertRawValue(value_shared, v_user_cal_class1.riga(3), DirectCast(v_user_cal_class1, OggettoDescrittoreClass).BytesSingolaVar, DirectCast(v_user_cal_class1, OggettoDescrittoreClass).Signed)
 
             ' Column 0 holds the row names, so breakpoint ii goes to column ii + 1. Row 0 is the
-            ' axis and row 1 holds the values. CInt throws OverflowException for a raw value above
-            ' Integer.MaxValue.
-            CalibrationEditor.ApplicationModule.VectorView.Vettore_visualizzato(i_cal, 0, ii + 1) = CInt(value_shared)
-            CalibrationEditor.ApplicationModule.VectorView.Vettore_default(i_cal, 0, ii + 1) = CInt(value_shared)
+            ' axis and row 1 holds the values. The low 32 bits of the raw value are kept as an
+            ' Integer.
+            CalibrationEditor.ApplicationModule.VectorView.Vettore_visualizzato(i_cal, 0, ii + 1) = BitConverter.ToInt32(BitConverter.GetBytes(value_shared), 0)
+            CalibrationEditor.ApplicationModule.VectorView.Vettore_default(i_cal, 0, ii + 1) = BitConverter.ToInt32(BitConverter.GetBytes(value_shared), 0)
             SetCellDisplayValue(i_cal, 0, ii + 1, valore_riga_intervallo1, i_oggetto, 3)
 
         Next ii
@@ -107,14 +107,14 @@ Partial Module CalibrationGridHelper
         k_NO_BASE = 0
         For ii = 0 To DirectCast(v_userCalClass2, OggettoDescrittoreClass).Bp1Count - 1
 
-            ' Values are read at a fixed stride of 2 bytes, not BytesSingolaVar. With QByte 200
+            ' Values are read at a stride of BytesSingolaVar. With QByte 200, 2 bytes per value
             ' and ii = 4 the offset is 208. k_NO_BASE is 0 here, so it adds nothing.
-            If Not ReadPackedValue(i_cal, AppState.CalibrationGlobals.Calibrations(i_cal).OGGETTI_ARRAY(i_oggetto), DirectCast(v_userCalClass2, OggettoDescrittoreClass).byte_inizio.QByte + ((ii + k_NO_BASE) * 2), AppState.CalibrationGlobals.Calibrations(i_cal).BasicCalibrationInfo.Devicename, AppState.CalibrationGlobals.Calibrations(i_cal).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, value, click) Then : End If
+            If Not ReadPackedValue(i_cal, AppState.CalibrationGlobals.Calibrations(i_cal).OGGETTI_ARRAY(i_oggetto), DirectCast(v_userCalClass2, OggettoDescrittoreClass).byte_inizio.QByte + ((ii + k_NO_BASE) * DirectCast(v_userCalClass2, OggettoDescrittoreClass).BytesSingolaVar), AppState.CalibrationGlobals.Calibrations(i_cal).BasicCalibrationInfo.Devicename, AppState.CalibrationGlobals.Calibrations(i_cal).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue, value, click) Then value = 0
 
             valore_riga_intervallo_2 = ConvertRawValue(value, v_userCalClass2.riga(2), DirectCast(v_userCalClass2, OggettoDescrittoreClass).BytesSingolaVar, DirectCast(v_userCalClass2, OggettoDescrittoreClass).Signed)
 
-            CalibrationEditor.ApplicationModule.VectorView.Vettore_visualizzato(i_cal, 1, ii + 1) = CInt(value)
-            CalibrationEditor.ApplicationModule.VectorView.Vettore_default(i_cal, 1, ii + 1) = CInt(value)
+            CalibrationEditor.ApplicationModule.VectorView.Vettore_visualizzato(i_cal, 1, ii + 1) = BitConverter.ToInt32(BitConverter.GetBytes(value), 0)
+            CalibrationEditor.ApplicationModule.VectorView.Vettore_default(i_cal, 1, ii + 1) = BitConverter.ToInt32(BitConverter.GetBytes(value), 0)
 
             SetCellDisplayValue(i_cal, 1, ii + 1, valore_riga_intervallo_2, i_oggetto, 2)
 
