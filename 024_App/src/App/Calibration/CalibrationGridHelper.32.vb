@@ -93,15 +93,15 @@ Partial Module CalibrationGridHelper
             ' caption.
             If Not ReadPackedValue(ArrayIndex, MyTab1asse, MyTab1asse.byte_inizio.QByte + (ii * MyTab1asse.BytesSingolaVar), CalibrationGlobals.Calibrations(ArrayIndex).BasicCalibrationInfo.Devicename _
             , CalibrationGlobals.Calibrations(ArrayIndex).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), indirizzo_assoluto, bMudeFromGoHiend) Then
+                indirizzo_assoluto = 0
             End If
             ' The raw value goes into both Vettore_visualizzato and Vettore_default, so a freshly
-            ' loaded cell never counts as modified. CInt throws OverflowException if a raw value
-            ' exceeds Int32.MaxValue.
+            ' loaded cell never counts as modified. The low 32 bits of the raw value are kept.
             valore_asse = ConvertRawValue(indirizzo_assoluto, MyTab1asse.riga(3), MyTab1asse.BytesSingolaVar, MyTab1asse.Signed)
             'salva il valore del parametro nella matrice dei valori
-            ApplicationModule.ContentArray.Vettore_visualizzato(ArrayIndex, 0, ii + 1) = CInt(indirizzo_assoluto)
+            ApplicationModule.ContentArray.Vettore_visualizzato(ArrayIndex, 0, ii + 1) = BitConverter.ToInt32(BitConverter.GetBytes(indirizzo_assoluto), 0)
             'salva il valore del parametro nella matrice dei valori di default (quelli usati per il controllo modifiche)
-            ApplicationModule.ContentArray.Vettore_default(ArrayIndex, 0, ii + 1) = CInt(indirizzo_assoluto)
+            ApplicationModule.ContentArray.Vettore_default(ArrayIndex, 0, ii + 1) = BitConverter.ToInt32(BitConverter.GetBytes(indirizzo_assoluto), 0)
             'salva il valore modificato nella matrice
             SetCellDisplayValue(ArrayIndex, 0, ii + 1, valore_asse, IndiceOggetto, 3)
         Next
@@ -116,13 +116,14 @@ Partial Module CalibrationGridHelper
             ' MyTab2asse.Bp1Count because an axis table is one-dimensional.
             If Not ReadPackedValue(ArrayIndex, MyTab2asse, MyTab2asse.byte_inizio.QByte + (kk * MyTab2asse.BytesSingolaVar), CalibrationGlobals.Calibrations(ArrayIndex).BasicCalibrationInfo.Devicename _
             , CalibrationGlobals.Calibrations(ArrayIndex).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), indirizzo_assoluto2, bMudeFromGoHiend) Then
+                indirizzo_assoluto2 = 0
             End If
 
             valore_asse = ConvertRawValue(indirizzo_assoluto2, MyTab2asse.riga(3), MyTab2asse.BytesSingolaVar, MyTab2asse.Signed)
             'salva il valore del parametro nella matrice dei valori
-            ApplicationModule.ContentArray.Vettore_visualizzato(ArrayIndex, kk + 1, 0) = CInt(indirizzo_assoluto2)
+            ApplicationModule.ContentArray.Vettore_visualizzato(ArrayIndex, kk + 1, 0) = BitConverter.ToInt32(BitConverter.GetBytes(indirizzo_assoluto2), 0)
             'salva il valore del parametro nella matrice dei valori di default (quelli usati per il controllo modifiche)
-            ApplicationModule.ContentArray.Vettore_default(ArrayIndex, kk + 1, 0) = CInt(indirizzo_assoluto2)
+            ApplicationModule.ContentArray.Vettore_default(ArrayIndex, kk + 1, 0) = BitConverter.ToInt32(BitConverter.GetBytes(indirizzo_assoluto2), 0)
             'salva il valore modificato nella matrice
             SetCellDisplayValue(ArrayIndex, kk + 1, 0, valore_asse, IndiceOggetto, 4)
 
@@ -136,19 +137,20 @@ Partial Module CalibrationGridHelper
 
                 StartIndex = IndirizzoWord
 
-                ' Values are read row by row, each element taken as 2 bytes wide. With Bp1Count =
+                ' Values are read row by row, each element BytesSingolaVar bytes wide. With Bp1Count =
                 ' 8, cell (kk=2, ii=3) is element (2-1)*8 + (3-1) = 10, read at byte_inizio.QByte
-                ' + 20.
+                ' + 20 for 2-byte entries.
                 StartIndex = StartIndex + ((kk - 1) * MyTab.Bp1Count)
                 StartIndex = StartIndex + (ii - 1)
-                If Not ReadPackedValue(ArrayIndex, CalibrationGlobals.Calibrations(ArrayIndex).OGGETTI_ARRAY(IndiceOggetto), MyTab.byte_inizio.QByte + StartIndex * 2, CalibrationGlobals.Calibrations(ArrayIndex).BasicCalibrationInfo.Devicename _
+                If Not ReadPackedValue(ArrayIndex, CalibrationGlobals.Calibrations(ArrayIndex).OGGETTI_ARRAY(IndiceOggetto), MyTab.byte_inizio.QByte + StartIndex * MyTab.BytesSingolaVar, CalibrationGlobals.Calibrations(ArrayIndex).BasicCalibrationInfo.Devicename _
               , CalibrationGlobals.Calibrations(ArrayIndex).BasicCalibrationInfo.IndirizzoAssolutoInizioTabSelezionata.ReadOnlyAddressValue(), LastKeyCanale2, bMudeFromGoHiend) Then
+                    LastKeyCanale2 = 0
                 End If
 
                 valore_asse = ConvertRawValue(LastKeyCanale2, MyTab.riga(2), MyTab.BytesSingolaVar, MyTab.Signed)
 
-                ApplicationModule.ContentArray.Vettore_visualizzato(ArrayIndex, kk, ii) = CInt(LastKeyCanale2)
-                ApplicationModule.ContentArray.Vettore_default(ArrayIndex, kk, ii) = CInt(LastKeyCanale2)
+                ApplicationModule.ContentArray.Vettore_visualizzato(ArrayIndex, kk, ii) = BitConverter.ToInt32(BitConverter.GetBytes(LastKeyCanale2), 0)
+                ApplicationModule.ContentArray.Vettore_default(ArrayIndex, kk, ii) = BitConverter.ToInt32(BitConverter.GetBytes(LastKeyCanale2), 0)
                 'valore assunto della variabile
                 SetCellDisplayValue(ArrayIndex, kk, ii, valore_asse, IndiceOggetto, 2)
             Next
