@@ -56,6 +56,7 @@ Partial Friend Module CalibrationGridHelper
 
                 ' Mode 2 matches objects by FactoryName and mode 1 by start address QByte; any
                 ' other mode treats them as compatible.
+                If OnlineEditing_OggLastColCalibSrc_Codice_intero > 0 Then
                 Select Case AppState.CalibrationGlobals.Calibrations(ind_calibr).CompareMode_Class
                     Case 2
                         If CType(AppState.CalibrationGlobals.Calibrations(ind_calibr).OGGETTI_ARRAY(lastIndOgg), CalneZa.OggettoDescrittoreClass).FactoryName <> CType(AppState.CalibrationGlobals.Calibrations(finestra_confronto).OGGETTI_ARRAY(OnlineEditing_OggLastColCalibSrc_Codice_intero), CalneZa.OggettoDescrittoreClass).FactoryName Then
@@ -68,13 +69,14 @@ Partial Friend Module CalibrationGridHelper
                             bOggettiCompatibili = False
                         End If
                 End Select
+                End If
             End If
         Else
             bOggettiCompatibili = False
         End If
 
         If bFinestraConfrontoValida Then
-            If (finestra_confronto > -1) Then
+            If (finestra_confronto > -1) And (OnlineEditing_OggLastColCalibSrc_Codice_intero > 0) Then
                 ' The comparison window is coloured against this window's selected object; when -1
                 ' is passed, ColorCell only checks defaults.
                 If (OnlineEditing_OggLastColCalibSrc_Codice_intero > 0) And bOggettiCompatibili Then
@@ -398,9 +400,9 @@ Partial Friend Module CalibrationGridHelper
                 Wg = valore_ulong
                 Kg = valore_letto
             Else
-                valore_ulong = CULng(ApplicationModule.ContentArray.Vettore_visualizzato(Gu, nj, ni))
+                valore_ulong = CULng(ApplicationModule.ContentArray.Vettore_visualizzato(Gu, nj, ni) And &HFFFFFFFFL)
                 zs = tmp_DescrOggetto.riga(nt).Scaling.Bintoing_X(valore_ulong, CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(tmp_DescrOggetto, OggettoDescrittoreClass).Signed)
-                valore_letto = CULng(ApplicationModule.ContentArray.Vettore_default(Gu, nj, ni))
+                valore_letto = CULng(ApplicationModule.ContentArray.Vettore_default(Gu, nj, ni) And &HFFFFFFFFL)
                 V4 = tmp_DescrOggetto.riga(nt).Scaling.Bintoing_X(valore_letto, CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(tmp_DescrOggetto, OggettoDescrittoreClass).Signed)
                 Wg = valore_ulong
                 Kg = valore_letto
@@ -433,7 +435,7 @@ Partial Friend Module CalibrationGridHelper
                 tmp_val_double = tmp_DescrOggetto.riga(il_NJ).Scaling.Bintoing_X(tmp_val_char, CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(tmp_DescrOggetto, OggettoDescrittoreClass).Signed)
 
             Else
-                tmp_val_ulong = ApplicationModule.ContentArray.Vettore_visualizzato(Gu, nj, oi)
+                tmp_val_ulong = ApplicationModule.ContentArray.Vettore_visualizzato(Gu, nj, oi) And &HFFFFFFFFL
 
                 tmp_val_double = tmp_DescrOggetto.riga(il_NJ).Scaling.Bintoing_X(tmp_val_ulong, CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(tmp_DescrOggetto, OggettoDescrittoreClass).Signed)
 
@@ -464,7 +466,7 @@ Partial Friend Module CalibrationGridHelper
             tmp_val_char = ApplicationModule.ContentArray.Vettore_visualizzato(Gu, nj, ni)
             GetScaledValue = tmp_DescrOggetto.riga(il_NJ).Scaling.Bintoing_X(tmp_val_char, CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(tmp_DescrOggetto, OggettoDescrittoreClass).Signed)
         Else
-            tmp_val_ulong = ApplicationModule.ContentArray.Vettore_visualizzato(Gu, nj, ni)
+            tmp_val_ulong = ApplicationModule.ContentArray.Vettore_visualizzato(Gu, nj, ni) And &HFFFFFFFFL
             GetScaledValue = tmp_DescrOggetto.riga(il_NJ).Scaling.Bintoing_X(tmp_val_ulong, CType(tmp_DescrOggetto, OggettoDescrittoreClass).BytesSingolaVar, CType(tmp_DescrOggetto, OggettoDescrittoreClass).Signed)
         End If
 
