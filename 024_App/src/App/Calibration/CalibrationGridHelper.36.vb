@@ -48,9 +48,9 @@ Partial Module CalibrationGridHelper
 			Calibrations(TargetForExportTMP).selchange_proibito = True
 			' The source-only flags above are narrowed by the target's own properties. A part that
 			' is not compatible with the target is switched off for export.
-			HasChanges = AllowReorder And Not OGG2.Equispaziato And Not OGG2.ArrayConAssiCondivisi And Not OGG.BpVirtuali
+			HasChanges = AllowReorder And Not OGG2.Equispaziato And Not OGG2.ArrayConAssiCondivisi And Not OGG2.BpVirtuali
 			If Not HasChanges Then CanExportRows = False
-			TargetColumnsCompatible = AllowResize And OGG2.tipondim = 2 And Not OGG2.Equispaziato And Not OGG2.ArrayConAssiCondivisi And Not OGG.BpVirtuali
+			TargetColumnsCompatible = AllowResize And OGG2.tipondim = 2 And Not OGG2.Equispaziato And Not OGG2.ArrayConAssiCondivisi And Not OGG2.BpVirtuali
 			If Not TargetColumnsCompatible Then CanExportColumns = False
 			IsReady = AllowSort And Not OGG2.AsseCondiviso
 			If Not IsReady Then CanExportBlock = False
