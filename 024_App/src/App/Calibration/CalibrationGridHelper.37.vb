@@ -48,7 +48,7 @@ Partial Module CalibrationGridHelper
             elemento_array1 = CalibrationGlobals.Calibrations(ind_form).indice_ultimo_oggetto_selezionato
             col1 = GetDataTypeCode(ind_form, elemento_array1, dataRow, dataCol)
             With CalibrationGlobals.Calibrations(ind_form).OGGETTI_ARRAY(elemento_array1)
-                col1_phy_value = .riga(col1).Scaling.Bintoing_X(CType(ApplicationModule.ContentArray.Vettore_visualizzato(ind_form, dataRow, dataCol), UInt64), .BytesSingolaVar, .Signed)
+                col1_phy_value = .riga(col1).Scaling.Bintoing_X(CType(ApplicationModule.ContentArray.Vettore_visualizzato(ind_form, dataRow, dataCol) And &HFFFFFFFFL, UInt64), .BytesSingolaVar, .Signed)
                 col1_str_value = FORMATTA_VALORE(col1_phy_value, .riga(col1).Format)
             End With
 
@@ -56,7 +56,7 @@ Partial Module CalibrationGridHelper
             elemento_array2 = CalibrationGlobals.Calibrations(i_curva1).indice_ultimo_oggetto_selezionato
             col2 = GetDataTypeCode(i_curva1, elemento_array2, dataRow, dataCol)
             With CalibrationGlobals.Calibrations(i_curva1).OGGETTI_ARRAY(elemento_array2)
-                col2_phy_value = .riga(col2).Scaling.Bintoing_X(CType(ApplicationModule.ContentArray.Vettore_visualizzato(i_curva1, dataRow, dataCol), UInt64), .BytesSingolaVar, .Signed)
+                col2_phy_value = .riga(col2).Scaling.Bintoing_X(CType(ApplicationModule.ContentArray.Vettore_visualizzato(i_curva1, dataRow, dataCol) And &HFFFFFFFFL, UInt64), .BytesSingolaVar, .Signed)
                 col2_str_value = FORMATTA_VALORE(col2_phy_value, .riga(col2).Format)
             End With
 
@@ -134,7 +134,7 @@ Partial Module CalibrationGridHelper
         Dim indice_oggetto As Integer
         Dim str1 As String
         Dim str2 As String
-        Dim vecchio_valore As Integer
+        Dim vecchio_valore As UInt64
         Dim phVal1 As Double
         Dim phVal2 As Double
 
@@ -152,16 +152,16 @@ Partial Module CalibrationGridHelper
 
             ' The old value is read from the reference calibration when one is loaded, otherwise
             ' from this form's stored content. The new value always comes from
-            ' Vettore_visualizzato.
+            ' Vettore_visualizzato, whose Integer holds the raw value's low 32 bits.
             If CalibrationGlobals.Calibrations(ind_form).ReferenceCalibrationLoaded Then
-                vecchio_valore = ApplicationModule.ContentArray.Vettore_visualizzato(CalibrationGlobals.Calibrations(ind_form).ReferenceCalibrationIndex, ind_x, ind_y)
+                vecchio_valore = (ApplicationModule.ContentArray.Vettore_visualizzato(CalibrationGlobals.Calibrations(ind_form).ReferenceCalibrationIndex, ind_x, ind_y) And &HFFFFFFFFL)
             Else
-                vecchio_valore = ApplicationModule.ContentArray.Vettore_visualizzato(ind_form, ind_x, ind_y) ' V6.5.001 29/04/2013	
+                vecchio_valore = (ApplicationModule.ContentArray.Vettore_visualizzato(ind_form, ind_x, ind_y) And &HFFFFFFFFL) ' V6.5.001 29/04/2013	
             End If
 
 
             phVal1 = ConvertRawValue(vecchio_valore, .riga(indice_riga), .BytesSingolaVar, .Signed)
-            phVal2 = ConvertRawValue(ApplicationModule.ContentArray.Vettore_visualizzato(ind_form, ind_x, ind_y), .riga(indice_riga), .BytesSingolaVar, .Signed)
+            phVal2 = ConvertRawValue((ApplicationModule.ContentArray.Vettore_visualizzato(ind_form, ind_x, ind_y) And &HFFFFFFFFL), .riga(indice_riga), .BytesSingolaVar, .Signed)
             str1 = FORMATTA_VALORE(phVal1, .riga(indice_riga).Format)
             str2 = FORMATTA_VALORE(phVal2, .riga(indice_riga).Format)
 
