@@ -284,6 +284,7 @@ Partial Module CalibrationGridHelper
 
 
         Dim fres As Boolean = ECTReadVARFromMemoryDM(Me_index, Calibrations(Me_index).BasicCalibrationInfo.Devicename, adr, nbytes, NBBA, True, data)
+        If Not fres Then Return
 
         Dim flag As Boolean = True
 
