@@ -152,7 +152,7 @@ Partial Module CalibrationGridHelper
                             End If
                             If success = True Then Exit Do
 
-                            If Not mapReopenFlag Then
+                            If mapReopenFlag Then
                                 If Not Calibrations(idxBackground).BasicCalibrationInfo.ContenutoCampoPerAperturaMappa = "" Then
                                     If CalibrationAccess.VerifyPasswordAndOpenMapping(idxBackground, Calibrations(idxBackground).BasicCalibrationInfo.Devicename, Calibrations(idxBackground).BasicCalibrationInfo.Calibration1BasedIndex, Calibrations(idxBackground).BasicCalibrationInfo.ContenutoCampoPerAperturaMappa, Calibrations(idxBackground).BasicCalibrationInfo.IndirizzoAssolutoWwTabSelezionata, mappaAperta, False) = True Then
                                         deltaTime = My.Computer.Clock.TickCount
