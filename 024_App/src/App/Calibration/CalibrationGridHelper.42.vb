@@ -504,7 +504,7 @@ Partial Module CalibrationGridHelper
                     End If
 
                     Dim tipo_variabile As String = "MAP"
-                    Dim indice_all_interno_matrice_generale As Integer = 1
+                    Dim indice_all_interno_matrice_generale As Integer = -1
 
                     For kq = 1 To UBound(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY)
                         If CType(AppState.CalibrationGlobals.Calibrations(indice_modulo).OGGETTI_ARRAY(kq), CalneZa.OggettoDescrittoreClass).FactoryName = nome_file_factory Then
@@ -713,6 +713,8 @@ Partial Module CalibrationGridHelper
                 ok = False
             End Try
 
+        Else
+            ok = False
         End If
 
 
