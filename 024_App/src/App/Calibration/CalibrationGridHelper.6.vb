@@ -16,7 +16,8 @@ Partial Module CalibrationGridHelper
     ''' Saves one calibration table to fileName in the format picked by its extension. Returns True
     ''' only when the save counts as done and the on-screen state has been refreshed. It returns
     ''' False when the user cancels the header prompt (cancelled is then True), when the address
-    ''' range is not chosen, or when a BIN or S-record/HEX write fails.
+    ''' range is not chosen or its size is declined, or when a BIN, TABX/ECFX/LRNX,
+    ''' TAB/ECF/LRN or S-record/HEX write fails.
     ''' </summary>
     Public Function SaveCalibrationTableToFile(ByVal calIndex As Integer, _
                                ByVal fileName As String, _
@@ -248,6 +249,7 @@ Partial Module CalibrationGridHelper
                     ds.WriteXml(XmlTextWriter_Object, XmlWriteMode.WriteSchema)
                     AppSettingsKeys.Cancella(fileName)
                 Catch
+                    saveFailed = True
                 End Try
                 XmlTextWriter_Object.Flush()
                 XmlTextWriter_Object.Close()
@@ -285,7 +287,7 @@ Partial Module CalibrationGridHelper
 
                 End If
 
-                If bln Then AppSettingsKeys.Cancella(fileName)
+                If bln Then AppSettingsKeys.Cancella(fileName) Else saveFailed = True
 
             ' The table is written from offset 0. A failure shows message 225 with the reason and
             ' marks the save as failed.
@@ -337,10 +339,15 @@ Partial Module CalibrationGridHelper
                     byteAddressSpace = selAddressSpace
                 Else
                     ' Message 226 appears only when the selection failed without a cancel. Either
-                    ' way the jump to FINE skips the restore and bookkeeping below, and the method
-                    ' returns False.
+                    ' way the snapshot is restored here, the jump to FINE skips the bookkeeping
+                    ' below, and the method returns False.
                     If Not selectionCancelled Then
                         MessageService.ShowMessage(My.Forms.MainWindow, ApplicationModule.SettingsDataSet, ApplicationModule.CalibrationDataSet, CalibrationGlobals.LanguageCode, MsgBoxStyle.Critical, 226, New String() {})
+                    End If
+                    If CalibrationGlobals.Calibrations(calIndex).BasicCalibrationInfo.TabelType = enmTableType.Table Then
+                        For mn As Integer = 0 To CalibrationGlobals.Calibrations(calIndex).BasicCalibrationInfo.num_bytes_tabella - 1
+                            CalibrationGlobals.Calibrations(calIndex).Tabella_array_0based(mn) = backupTable(mn)
+                        Next
                     End If
                     GoTo FINE
                 End If
@@ -380,6 +387,8 @@ Partial Module CalibrationGridHelper
                         End If
                         saveFailed = True
                     End If
+                Else
+                    saveFailed = True
                 End If
 
         End Select
