@@ -142,7 +142,7 @@ Partial Module CalibrationGridHelper
                 quickbyearray(1) = t_checksum_out(1)
 
                 If Not ModificaBytesLocali(d, t_kp_dato.byte_inizio.QByte, quickbyearray, t_kp_dato.lunghezza_in_bytes.QByte, make_check_sum_ok, CalibrationGlobals.Calibrations(d).BasicCalibrationInfo.DD_PageSize) Then
-
+                    Exit Sub
                 End If
 
                 ' The read value is set to the computed one, so a later comparison with the same
