@@ -129,6 +129,13 @@ Partial Module CalibrationGridHelper
 
                 AppState.CalibrationGlobals.Calibrations(indiceFinestra).CalibECTDevicesXMLClassObj.RicavaInsiemi_download_upload_editable_exportable(InsiemeCalibrazioni, 1, InsiemeDownload, InsiemeUpload, InsiemeEditabili, InsiemeExportabili)
 
+                If InsiemeEditabili.Length = 0 Then
+                    CalibrationUi.CalibrationStateReset.ResetCalibrationMenu(AppState.CalibrationGlobals.CalibrationMenus(indiceFinestra))
+                    _dataset.Dispose()
+                    CalibrationFiles.CalibrationLoader.ResetCalibrationView(indiceFinestra)
+                    Exit Sub
+                End If
+
                 ' These settings come from the first editable table. They are overwritten below
                 ' with those of the selected table, once the index has been checked.
                 AppState.CalibrationGlobals.Calibrations(indiceFinestra).BasicCalibrationInfo.DD_PageSize = DorroLio.ZenbeDor.PageSizeFromOpenedDatabase(InsiemeEditabili(0), "", avd)
